@@ -320,14 +320,14 @@ Public NotInheritable Class SilaImportHeaderDetector
 
     Private Shared Function FirstNonBlankRow(cells As IList(Of String())) As Integer
         For index As Integer = 0 To cells.Count - 1
-            If Not SilaImportClipboardParser.IsBlankRow(cells(index)) Then Return index
+            If Not VelratoImportClipboardParser.IsBlankRow(cells(index)) Then Return index
         Next
         Return -1
     End Function
 
     Private Shared Function IsNumber(text As String) As Boolean
         Dim value As Decimal
-        Return SilaImportValueParser.TryParseDecimal(text, value)
+        Return VelratoImportValueParser.TryParseDecimal(text, value)
     End Function
 
     Private Shared Function LooksLikeHeaderRow(cells As IList(Of String()), rowIndex As Integer) As Boolean

@@ -93,11 +93,11 @@ Public NotInheritable Class SilaBranchCompanyLink
                 .Password = Link.Password,
                 .CompanyName = Link.Database.Trim()}
             ' The cloud flag is set before saving, so the saved link carries it.
-            Parameters.IsCloud = SilaBranchCloudDevice.IsCloudCompany(Parameters.Database)
+            Parameters.IsCloud = VelratoBranchCloudDevice.IsCloudCompany(Parameters.Database)
             ' Saving comes before the test, so every later outcome except an exception here keeps
             ' the parameters on disk.
-            SilaBranchOutboxUpload.SaveLink(
-                SilaBranchOutboxUpload.StoreFolderFor(branchConnectionString),
+            VelratoBranchOutboxUpload.SaveLink(
+                VelratoBranchOutboxUpload.StoreFolderFor(branchConnectionString),
                 Parameters)
 
             'The parameters are saved first; one test decides whether the
@@ -107,7 +107,7 @@ Public NotInheritable Class SilaBranchCompanyLink
                     ' The send runs on a worker so the wait can be bounded. On timeout it is not
                     ' cancelled and may still finish after this returns.
                     Dim Sending As Task(Of SilaBranchOutboxSendResult) = Task.Run(
-                        Function() SilaBranchOutboxUpload.SendNow(branchConnectionString))
+                        Function() VelratoBranchOutboxUpload.SendNow(branchConnectionString))
                     ' A send that threw surfaces here as an AggregateException and ends in the
                     ' outer handler as failed.
                     Dim Done As Boolean = Sending.Wait(TimeSpan.FromMinutes(SendWaitMinutes))
@@ -171,7 +171,7 @@ Public NotInheritable Class SilaBranchCompanyLink
             ' The timeout and pooling override whatever the company string carries. With pooling
             ' off, each test opens a real connection and performs a fresh login.
             Dim Builder As New SqlConnectionStringBuilder(
-                SilaBranchOutboxUpload.CompanyConnectionString(link)) With {
+                VelratoBranchOutboxUpload.CompanyConnectionString(link)) With {
                 .ConnectTimeout = TryTimeoutSeconds,
                 .Pooling = False}
 

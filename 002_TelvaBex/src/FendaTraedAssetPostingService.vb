@@ -6,12 +6,12 @@ Public Module FendaTraedAssetPostingService
     ''' limits the column to the books linked to the user's role groups.
     ''' </summary>
     Friend Function AllowedBookFilter(column As String) As String
-        Dim userNo = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim userNo = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         ' "1=0" makes every book query return no rows, so posting fails with a missing-book
         ' message.
         If userNo < 0 Then Return " AND 1=0 "
         If userNo = 0 Then Return " "
-        Return " AND " & column & " IN(SELECT gs.SheetID FROM dbo.TblGroupAndSheet gs WHERE gs.GroupNo IN(" & SilaWorkspaceAuthorizationService.RoleGroupNumbersSql(userNo) & ")) "
+        Return " AND " & column & " IN(SELECT gs.SheetID FROM dbo.TblGroupAndSheet gs WHERE gs.GroupNo IN(" & VelratoWorkspaceAuthorizationService.RoleGroupNumbersSql(userNo) & ")) "
     End Function
 
     ''' <summary>
@@ -186,9 +186,9 @@ Public Module FendaTraedAssetPostingService
         ' -1 means no classification. The overloads without a classification argument pass it.
         If level = -1 Then Return ""
         ' If setting the header level returns a message, the journal is not raised.
-        Dim turnAt As String = FendaTraedAssetUnitOfWork.Execute(SilaDocumentClassificationFamilies.HeaderLevelSql(table, keyColumn, keyValue, level))
+        Dim turnAt As String = FendaTraedAssetUnitOfWork.Execute(VelratoDocumentClassificationFamilies.HeaderLevelSql(table, keyColumn, keyValue, level))
         If turnAt.Trim <> "" Then Return turnAt
-        Return FendaTraedAssetUnitOfWork.Execute(SilaDocumentClassificationFamilies.RaiseJournalSql(table, keyColumn, keyValue))
+        Return FendaTraedAssetUnitOfWork.Execute(VelratoDocumentClassificationFamilies.RaiseJournalSql(table, keyColumn, keyValue))
     End Function
 
     Private Function TableHasColumn(table As DataTable, columnName As String) As Boolean
@@ -221,7 +221,7 @@ Public Module FendaTraedAssetPostingService
         End If
 
         Dim result As New FendaTraedAssetPostResult With {.Success = False}
-        Dim classificationMessage = SilaDocumentClassificationFamilies.Validate(documentClassification)
+        Dim classificationMessage = VelratoDocumentClassificationFamilies.Validate(documentClassification)
         If classificationMessage <> "" Then
             result.ErrorMessage = classificationMessage
             Return result
@@ -445,7 +445,7 @@ Public Module FendaTraedAssetPostingService
 
         FendaTraedAssetService.EnsureFixedAssetSchema(True)
         Dim result As New FendaTraedAssetPostResult With {.Success = False}
-        Dim classificationMessage = SilaDocumentClassificationFamilies.Validate(documentClassification)
+        Dim classificationMessage = VelratoDocumentClassificationFamilies.Validate(documentClassification)
         If classificationMessage <> "" Then
             result.ErrorMessage = classificationMessage
             Return result
@@ -579,7 +579,7 @@ Public Module FendaTraedAssetPostingService
 
         FendaTraedAssetService.EnsureFixedAssetSchema(True)
         Dim result As New FendaTraedAssetPostResult With {.Success = False}
-        Dim classificationMessage = SilaDocumentClassificationFamilies.Validate(documentClassification)
+        Dim classificationMessage = VelratoDocumentClassificationFamilies.Validate(documentClassification)
         If classificationMessage <> "" Then
             result.ErrorMessage = classificationMessage
             Return result

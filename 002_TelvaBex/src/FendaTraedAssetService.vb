@@ -193,7 +193,7 @@ Public Module FendaTraedAssetService
                 ' Cleared before running, so a failure against a new connection string does not
                 ' leave the flag True from an earlier database.
                 _schemaEnsured = False
-                Dim err As String = VelratoDatabaseSchemaUpdateService.ExecuteSchemaSql(GetFixedAssetSchemaSql(), "لم يتم تجهيز جداول الأصول الثابتة.")
+                Dim err As String = SilaDatabaseSchemaUpdateService.ExecuteSchemaSql(GetFixedAssetSchemaSql(), "لم يتم تجهيز جداول الأصول الثابتة.")
                 If err.Trim <> "" Then
                     ' With showMessage False the failure is silent and shows only through
                     ' _schemaEnsured.

@@ -616,7 +616,7 @@ Public Module FendaTraedAssetUiSupport
         If selectionContext IsNot Nothing Then guardedControls.AddRange(selectionContext)
         ' The guard is checked after the dialog, after the read and before reporting an error. A
         ' False result leaves all editors untouched.
-        Dim selectionStillCurrent = SilaItemPickerEditorSupport.CaptureSelectionGuard(nameEdit, Function() OBJ.SQLconn IsNot Nothing AndAlso String.Equals(currentConnection, OBJ.SQLconn.ConnectionString, StringComparison.Ordinal), guardedControls.ToArray())
+        Dim selectionStillCurrent = VelratoItemPickerEditorSupport.CaptureSelectionGuard(nameEdit, Function() OBJ.SQLconn IsNot Nothing AndAlso String.Equals(currentConnection, OBJ.SQLconn.ConnectionString, StringComparison.Ordinal), guardedControls.ToArray())
 
         Try
             Using search As New FrmSearchItem()
@@ -868,7 +868,7 @@ Public Module FendaTraedAssetUiSupport
         ' Adds the main view's active filter to the report frame, so the printout records which
         ' rows were included.
         reportFrame.AddGridFilter(TryCast(grid.MainView, GridView))
-        SilaReportFrame.Apply(gridLink, reportFrame)
+        VelratoReportFrame.Apply(gridLink, reportFrame)
 
         ' The document title also becomes the default file name for exports from the preview.
         printSys.ExportOptions.PrintPreview.DefaultFileName = documentTitle

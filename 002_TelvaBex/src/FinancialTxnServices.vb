@@ -59,7 +59,7 @@ Public NotInheritable Class SilaFinancialTxnRights
         Dim rights As New SilaFinancialTxnRights
         Try
             Dim route As String = "accounting.financialtxn"
-            Dim accountingScopeAvailable As Boolean = SilaModuleAccessService.ScopeAvailable("Accounting")
+            Dim accountingScopeAvailable As Boolean = VelratoModuleAccessService.ScopeAvailable("Accounting")
             ' Access needs both the Accounting scope and the route permission; without it the
             ' route rights below stay False.
             rights.Access = accountingScopeAvailable AndAlso SilaPermissionEvaluator.CanExecute(route & ".access", False)

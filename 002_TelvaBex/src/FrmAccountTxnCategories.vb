@@ -43,7 +43,7 @@ Public Class FrmAccountTxnCategories
     Private Sub LoadCategories()
         Using SaveStatus.BeginLoading()
             _table.Rows.Clear()
-            Dim Source As DataTable = TelvaBex.VelratoAccountTransactionService.LoadCategories(OBJ.SQLconn.ConnectionString)
+            Dim Source As DataTable = TelvaBex.SilaAccountTransactionService.LoadCategories(OBJ.SQLconn.ConnectionString)
             For Each row As DataRow In Source.Rows
                 _table.Rows.Add(row("CategoryID"), row("CategoryName"), row("TreeID"),
                                 row("TreeName"), row("SortOrder"))
@@ -114,7 +114,7 @@ Public Class FrmAccountTxnCategories
                     StatusLabel.Text = "اختر الحساب المقابل للتصنيف «" & name & "»."
                     Return
                 End If
-                TelvaBex.VelratoAccountTransactionService.SaveCategory(connectionString,
+                TelvaBex.SilaAccountTransactionService.SaveCategory(connectionString,
                     Convert.ToInt64(r("CategoryID"), CultureInfo.InvariantCulture), name,
                     Convert.ToInt64(r("TreeID"), CultureInfo.InvariantCulture),
                     Convert.ToInt32(r("SortOrder"), CultureInfo.InvariantCulture), userID, _rights)
@@ -146,7 +146,7 @@ Public Class FrmAccountTxnCategories
                        "حذف التصنيف «" & Convert.ToString(CurrentRow("CategoryName"), CultureInfo.InvariantCulture) _
                        & "»؟ السطور المؤكَّدة به لا تتغير.", Text, MessageBoxButtons.YesNo, _
                        MessageBoxIcon.Question) <> DialogResult.Yes Then Return
-                TelvaBex.VelratoAccountTransactionService.DeleteCategory(OBJ.SQLconn.ConnectionString, id, CLng(OBJ.ToDec(User, Nothing)), _rights)
+                TelvaBex.SilaAccountTransactionService.DeleteCategory(OBJ.SQLconn.ConnectionString, id, CLng(OBJ.ToDec(User, Nothing)), _rights)
                 LoadCategories()
             Else
                 _table.Rows.Remove(CurrentRow)

@@ -145,7 +145,7 @@ Public Class FrmAdmissionBoard
             BindAdmissions()
             BindRooms()
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmAdmissionBoard.RefreshAll", "تعذر تحميل لوحة الإيواء: " & ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmAdmissionBoard.RefreshAll", "تعذر تحميل لوحة الإيواء: " & ex.Message)
         Finally
             UseWaitCursor = False
             loading = False
@@ -262,7 +262,7 @@ Public Class FrmAdmissionBoard
         Try
             BindAdmissions()
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmAdmissionBoard.ReloadAdmissions", "تعذر تحميل المرضى: " & ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmAdmissionBoard.ReloadAdmissions", "تعذر تحميل المرضى: " & ex.Message)
         Finally
             loading = False
         End Try
@@ -334,7 +334,7 @@ Public Class FrmAdmissionBoard
             ' A new admission starts in the department the board is showing, or 0 when showing
             ' all.
             If enterNo = 0L Then screen.InitialEiadaNo = selectedEiada
-            SilaFormPlacement.CenterOnOwner(screen, Me, True)
+            VelratoFormPlacement.CenterOnOwner(screen, Me, True)
             screen.ShowDialog(Me)
         End Using
         ' The board reloads whatever the dialog result, because the file may have been changed
@@ -475,7 +475,7 @@ Public Class FrmAdmissionBoard
             }
             If Not showRooms Then info.AddFilter("القسم", If(selectedEiada = 0L, "كل الأقسام", DepartmentName()))
             info.AddGridFilter(grid)
-            SilaReportFrame.Apply(pcl, info)
+            VelratoReportFrame.Apply(pcl, info)
             ps.ExportOptions.PrintPreview.DefaultFileName = "الإيواء"
             pcl.CreateDocument()
             Using print As New FrmReport
@@ -488,7 +488,7 @@ Public Class FrmAdmissionBoard
             ' print failure.
             SetUserHistory(0, 0, "طباعة لوحة الإيواء", "طباعة " & docCaption & " عند الساعة: " & Now & " ")
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmAdmissionBoard.PrintClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub

@@ -13,7 +13,7 @@ Partial Public Class FrmAlamalyat
             dt = OBJ.GetDataTable("SELECT * FROM TblSheet WHERE Del<>1 AND SheetID=" & DocumentType_Sheet)
             ' A sheet from a branch the user may not access is treated as missing, so the user
             ' gets the same message as for no sheet.
-            If Not IsNothing(dt) AndAlso dt.Rows.Count > 0 AndAlso dt.Columns.Contains("BranchID") AndAlso Not VelratoBranchScope.BookAllowed(VelratoDimensionTags.ToId(dt.Rows(0)("BranchID"))) Then
+            If Not IsNothing(dt) AndAlso dt.Rows.Count > 0 AndAlso dt.Columns.Contains("BranchID") AndAlso Not VelratoBranchScope.BookAllowed(SilaDimensionTags.ToId(dt.Rows(0)("BranchID"))) Then
                 dt = Nothing
             End If
             ' A passed sheet must belong to this form's document type.

@@ -32,19 +32,19 @@ Partial Public Class FrmAlamalyat
         End If
         ' The lock is evaluated against the operation number typed in the form, before anything is
         ' written.
-        Dim DeleteLock = SilaHospitalFinancialLock.EvaluateForDocument(OBJ.SQLconn, Nothing, DocumentType_Sheet, OBJ.ToDec(AmalyaNo.Text, Nothing))
-        If SilaHospitalFinancialLock.BlocksEditingForUser(OBJ.ToDec(User, Nothing), DeleteLock) Then
+        Dim DeleteLock = VelratoHospitalFinancialLock.EvaluateForDocument(OBJ.SQLconn, Nothing, DocumentType_Sheet, OBJ.ToDec(AmalyaNo.Text, Nothing))
+        If VelratoHospitalFinancialLock.BlocksEditingForUser(OBJ.ToDec(User, Nothing), DeleteLock) Then
             XtraMessageBox.Show(DeleteLock.Reason, "الأمـان", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
         Dim StoredShiftError As String = ""
-        Dim StoredShiftID As Long = SilaHospitalShiftGuard.ReadStoredShiftID("TblAlamalyat", "AmalyaNo", OBJ.ToDec(AmalyaNo.Text, Nothing), StoredShiftError)
+        Dim StoredShiftID As Long = VelratoHospitalShiftGuard.ReadStoredShiftID("TblAlamalyat", "AmalyaNo", OBJ.ToDec(AmalyaNo.Text, Nothing), StoredShiftError)
         If StoredShiftError <> "" Then
             XtraMessageBox.Show("تعذر قراءة وردية العملية" & vbCrLf & StoredShiftError, "الأمـان", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
         Dim ShiftError As String = ""
-        If Not SilaHospitalShiftGuard.EditingAllowedForStoredShift(StoredShiftID, "عملية جراحية رقم: " & OBJ.ToDec(AmalyaNo.Text, Nothing), ShiftError) Then
+        If Not VelratoHospitalShiftGuard.EditingAllowedForStoredShift(StoredShiftID, "عملية جراحية رقم: " & OBJ.ToDec(AmalyaNo.Text, Nothing), ShiftError) Then
             XtraMessageBox.Show(ShiftError, "الأمـان", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
@@ -53,7 +53,7 @@ Partial Public Class FrmAlamalyat
         If R <> Windows.Forms.DialogResult.No Then
             ' The Using block disposes the scope lock on every exit, including the Exit Sub lines
             ' inside it. A Nothing result means the lock was not obtained.
-            Using FinancialLock = SilaHospitalFinancialScope.Acquire(OBJ.SQLconn, DocumentType_Sheet, OBJ.ToDec(AmalyaNo.Text, Nothing), 5000)
+            Using FinancialLock = VelratoHospitalFinancialScope.Acquire(OBJ.SQLconn, DocumentType_Sheet, OBJ.ToDec(AmalyaNo.Text, Nothing), 5000)
                 If FinancialLock Is Nothing Then
                     XtraMessageBox.Show("العملية قيد الاستخدام. أعد المحاولة", "الأمـان", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
@@ -61,9 +61,9 @@ Partial Public Class FrmAlamalyat
                 ' The shift is read again now that the lock is held. If it changed since the first
                 ' read, or editing is no longer allowed, nothing is deleted.
                 Dim CurrentShiftError As String = ""
-                Dim CurrentShiftID As Long = SilaHospitalShiftGuard.ReadStoredShiftID("TblAlamalyat", "AmalyaNo", OBJ.ToDec(AmalyaNo.Text, Nothing), CurrentShiftError)
+                Dim CurrentShiftID As Long = VelratoHospitalShiftGuard.ReadStoredShiftID("TblAlamalyat", "AmalyaNo", OBJ.ToDec(AmalyaNo.Text, Nothing), CurrentShiftError)
                 If CurrentShiftError <> "" OrElse CurrentShiftID <> StoredShiftID OrElse
-                   Not SilaHospitalShiftGuard.EditingAllowedForStoredShift(StoredShiftID, "عملية جراحية رقم: " & OBJ.ToDec(AmalyaNo.Text, Nothing), ShiftError) Then
+                   Not VelratoHospitalShiftGuard.EditingAllowedForStoredShift(StoredShiftID, "عملية جراحية رقم: " & OBJ.ToDec(AmalyaNo.Text, Nothing), ShiftError) Then
                     XtraMessageBox.Show("وردية العملية تغيرت أو أُقفلت. أعد فتح العملية ثم أعد المحاولة", "الأمـان", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If
@@ -210,7 +210,7 @@ Partial Public Class FrmAlamalyat
         Dim MyPrinterSetting = New PrinterSettings
         Dim PrinterName = MyPrinterSetting.PrinterName
         Dim MyRpt = New Rpt_Alamalya()
-        SilaReportBranding.ApplyFooter(MyRpt)
+        VelratoReportBranding.ApplyFooter(MyRpt)
         MyRpt.DataSource = DT : MyRpt.DataMember = "Header"        ' root operation; detail band shows the doctors
         ' The detail band binds to the relation name, so it lists only the doctors of the header
         ' row.
@@ -218,7 +218,7 @@ Partial Public Class FrmAlamalyat
         MyRpt.PrinterName = PrinterName
         Dim BIRTHDATE = OBJ.GetValue("SELECT BirthDate FROM TblSick WHERE SickNo=" & OBJ.ToDec(H("SickNo"), Nothing), "BirthDate")
         Dim AGEMONTHS As Object = OBJ.GetValue("SELECT AgeMonths FROM TblSick WHERE SickNo=" & OBJ.ToDec(H("SickNo"), Nothing), "AgeMonths")
-        MyRpt.Parameters("age").Value = SilaPatientAge.PrintParameter(CDate(BIRTHDATE), AGEMONTHS, Now.Date)
+        MyRpt.Parameters("age").Value = VelratoPatientAge.PrintParameter(CDate(BIRTHDATE), AGEMONTHS, Now.Date)
         ' The operation's real length, shown in the report header.
         Dim DurationValue As String = ""
         Dim DurationStart, DurationEnd As DateTime
@@ -289,7 +289,7 @@ Partial Public Class FrmAlamalyat
             If IsDBNull(DT.Rows(i)("ComName")) Then DT.Rows(i)("ComName") = "-"
         Next
         Dim MyRpt = New Rpt_harakat_amalyat()
-        SilaReportBranding.ApplyFooter(MyRpt)
+        VelratoReportBranding.ApplyFooter(MyRpt)
         MyRpt.DataSource = DT
         MyRpt.Parameters.Item("SumTotal").Value = OBJ.ToDec(DT.AsEnumerable().Sum(Function(x) CDec(OBJ.ToDec(x("DocAlqema"), Nothing))), "n3")
         MyRpt.Parameters.Item("UserName").Value = User

@@ -255,8 +255,8 @@ Partial Public Class FrmAlamalyat
     End Sub
 
     Private Sub EiadaTypeName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles EiadaTypeName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             EiadaTypeName_KeyDown(sender, New System.Windows.Forms.KeyEventArgs(System.Windows.Forms.Keys.Delete))
             Exit Sub
         End If
@@ -290,7 +290,7 @@ Partial Public Class FrmAlamalyat
     Private Sub EiadaTypeName_Click(sender As Object, e As EventArgs) Handles EiadaTypeName.Click
         ' A click that follows a delete-button press is consumed here, so clearing the field does
         ' not also reopen the search dialog.
-        If Not SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) AndAlso EiadaTypeName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then EiadaTypeName_ButtonClick(Nothing, Nothing)
+        If Not VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) AndAlso EiadaTypeName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then EiadaTypeName_ButtonClick(Nothing, Nothing)
     End Sub
 
     Private Sub EiadaTypeNo_TextChanged(sender As Object, e As EventArgs) Handles EiadaTypeNo.TextChanged

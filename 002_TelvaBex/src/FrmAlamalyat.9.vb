@@ -8,8 +8,8 @@ Partial Public Class FrmAlamalyat
     ''' does not reopen the search.
     ''' </summary>
     Private Sub EiadaName_ButtonClick(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles EiadaName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             EiadaName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -48,7 +48,7 @@ Partial Public Class FrmAlamalyat
     Private Sub EiadaName_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles EiadaName.Click
         ' This skips the Click raised by the delete button, which was already handled in
         ' ButtonClick.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         Dim textEditStyle As Boolean = EiadaName.Properties.TextEditStyle
         If textEditStyle Then EiadaName_ButtonClick(Nothing, Nothing)
     End Sub
@@ -62,8 +62,8 @@ Partial Public Class FrmAlamalyat
     End Sub
 
     Private Sub ItemName_ButtonClick(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles ItemName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ItemName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -104,7 +104,7 @@ Partial Public Class FrmAlamalyat
 
 
     Private Sub ItemName_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ItemName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         Dim textEditStyle As Boolean = ItemName.Properties.TextEditStyle
         If textEditStyle Then ItemName_ButtonClick(Nothing, Nothing)
     End Sub
@@ -301,7 +301,7 @@ Partial Public Class FrmAlamalyat
             End If
         Catch ex As Exception
             ' A load failure is reported in the count label, and the previous grid content stays.
-            RegisterCount.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmAlamalyat.BindOperationsRegister", "تعذر تحميل السجل: " & ex.Message)
+            RegisterCount.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmAlamalyat.BindOperationsRegister", "تعذر تحميل السجل: " & ex.Message)
         End Try
     End Sub
 

@@ -349,7 +349,7 @@ Public Class FrmApprovalAlert
             StatusLabel.Text = "اختر تنبيهًا من الشبكة أولًا." : Return Nothing
         ' The branch lock note is only shown. The invoice still opens.
         Dim lockNote As String = If(VelratoBranchMode.IsBranchDatabase,
-            VelratoBranchMode.SeededLockNote(VelratoBranchHeader.Invoice, row.FatoraID, row.Sheet), String.Empty)
+            VelratoBranchMode.SeededLockNote(SilaBranchHeader.Invoice, row.FatoraID, row.Sheet), String.Empty)
         If lockNote.Length > 0 Then StatusLabel.Text = lockNote
         Dim fatora As New FrmFatora With {
             .FormType_Number = CInt(row.BookType),

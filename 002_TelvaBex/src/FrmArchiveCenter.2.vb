@@ -173,7 +173,7 @@ Partial Public Class FrmArchiveCenter
         ' Opening the original needs exactly one file; multi-selection is ignored.
         If selected.Count = 1 Then
             Try
-                VelratoArchiveCenterRuntime.OpenOriginal(store, selected(0), Me)
+                SilaArchiveCenterRuntime.OpenOriginal(store, selected(0), Me)
             Catch ex As Exception
                 ErrorMessage(ex)
             End Try
@@ -357,7 +357,7 @@ Partial Public Class FrmArchiveCenter
                 }
             End If
             Dim title = If(NavigationTree.FocusedNode Is Nothing, "الأرشيف", Convert.ToString(NavigationTree.FocusedNode.GetValue(0)))
-            Dim recorder = VelratoArchiveAudioLauncher.Open(store, target, If(target Is Nothing, "", target.GroupName), title, Me, Nothing)
+            Dim recorder = SilaArchiveAudioLauncher.Open(store, target, If(target Is Nothing, "", target.GroupName), title, Me, Nothing)
             AddHandler recorder.RecordingSaved, Sub()
                                                     ' Recording can finish after the form has closed, so
                                                     ' refresh only while the form is still alive.
@@ -375,7 +375,7 @@ Partial Public Class FrmArchiveCenter
     Private Async Sub Loaded(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
             VelratoWorkspaceThemeHelper.ApplySemanticBackground(SearchBox, VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, VelratoWorkspaceThemeHelper.SuccessColor, 0.18F))
-            If store Is Nothing Then store = VelratoArchiveCenterRuntime.CreateStore()
+            If store Is Nothing Then store = SilaArchiveCenterRuntime.CreateStore()
             ' Diagnostics are offered only when the store's user ID is 0.
             Diagnostics.Available = store.UserID = 0
             Dim previewVisible = Registry.GetValue("HKEY_CURRENT_USER\Software\TelvaBex\Archive", "PreviewVisible", Nothing)
@@ -387,7 +387,7 @@ Partial Public Class FrmArchiveCenter
             binding = True
             Try
                 PrepareAuto.Available = TelvaBexModule.ProgDr IsNot Nothing AndAlso TelvaBexModule.ProgDr.Table.Columns.Contains("ArchivePrepareMode") AndAlso (store.UserID = 0 OrElse store.CanCreateRoot())
-                If PrepareAuto.Available Then PrepareAuto.Checked = VelratoArchivePreparePolicy.Automatic()
+                If PrepareAuto.Available Then PrepareAuto.Checked = SilaArchivePreparePolicy.Automatic()
             Finally
                 binding = False
             End Try

@@ -59,7 +59,7 @@ Partial Public Class FrmArchiveCenter
 
     Public Sub New()
         InitializeComponent()
-        AddHandler SilaDocumentClassificationRuntime.AccessInvalidated, AddressOf ClassificationAccessInvalidated
+        AddHandler VelratoDocumentClassificationRuntime.AccessInvalidated, AddressOf ClassificationAccessInvalidated
         FileGrid.DataSource = rows
         AddHandler searchDelay.Tick, AddressOf Search
         ' Thumbnails load as tiles are drawn, so only drawn items request one. TryCast passes
@@ -97,7 +97,7 @@ Partial Public Class FrmArchiveCenter
     Private Sub ErrorMessage(ex As Exception)
         ' Errors arriving after close are dropped, so neither the label nor the dialog is touched.
         If closed Then Return
-        StatusLabel.Text = SilaFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
+        StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
         FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmArchiveCenter.ErrorMessage", Me, ex.Message, MessageBoxIcon.Asterisk, "")
     End Sub
 

@@ -125,7 +125,7 @@ Partial Public Class FrmArchiveEditor
             If String.IsNullOrWhiteSpace(EditDescription.Text) Then EditDescription.Focus() : Throw New InvalidOperationException("اكتب وصفًا مختصرًا للتعديل.")
             ' Any existing file at the output path is deleted before the new version is written.
             If IO.File.Exists(output) Then IO.File.Delete(output)
-            If pdf Then VelratoArchiveDrawing.SavePdf(original, output, Recipe, "Velrato") Else VelratoArchiveDrawing.SaveImages(original, output, Recipe)
+            If pdf Then SilaArchiveDrawing.SavePdf(original, output, Recipe, "Velrato") Else SilaArchiveDrawing.SaveImages(original, output, Recipe)
             ' OutputPath is set only after a successful save. accepted stops the unsaved-changes
             ' prompt.
             _OutputPath = output : accepted = True : DialogResult = DialogResult.OK : Close()

@@ -106,7 +106,7 @@ Partial Public Class FrmArchiveRecord
         End If
         Preview.ShowMessage("جارٍ تحميل " & entry.FileName & "…")
         Try
-            Dim request As New VelratoArchivePreviewRequest With {.FileName = entry.FileName, .Caption = entry.RevisionCaption, .Materialize = Function() ReviewPath(entry)}
+            Dim request As New SilaArchivePreviewRequest With {.FileName = entry.FileName, .Caption = entry.RevisionCaption, .Materialize = Function() ReviewPath(entry)}
             If VelratoArchiveAudioPlayer.Supports(entry.FileType) Then request.AudioCaption = Function() entry.FileName
             Await Preview.ShowAsync(request)
         Catch ex As Exception

@@ -19,7 +19,7 @@ Partial Public Class FrmArchiveRecord
             ShowError(ex)
             Return
         End Try
-        Dim groups = SilaArchiveGroups.Normalize(If(targetFolder, AddTargetFolder()))
+        Dim groups = VelratoArchiveGroups.Normalize(If(targetFolder, AddTargetFolder()))
         Dim added As New List(Of SilaArchiveEntry)
         Dim failures As New List(Of String)
         ' While busy is set, new add, paste and pick requests return at once instead of
@@ -70,7 +70,7 @@ Partial Public Class FrmArchiveRecord
         Dim extension As String = ".png"
         Dim imagePath = staging.NewPath("صورة-" & DateTime.Now.ToString("yyyyMMdd-HHmmss") & extension)
         source.Save(imagePath, System.Drawing.Imaging.ImageFormat.Png)
-        Dim entry As New SilaArchiveEntry With {.FileName = Path.GetFileName(imagePath), .FileType = extension, .FileGroup = SilaArchiveGroups.Normalize(If(targetFolder, AddTargetFolder())), .LocalPath = imagePath, .LegacyImage = Not serviceArchiveEnabled, .SavedAt = DateTime.Now}
+        Dim entry As New SilaArchiveEntry With {.FileName = Path.GetFileName(imagePath), .FileType = extension, .FileGroup = VelratoArchiveGroups.Normalize(If(targetFolder, AddTargetFolder())), .LocalPath = imagePath, .LegacyImage = Not serviceArchiveEnabled, .SavedAt = DateTime.Now}
         entries.Add(entry)
         ApplyFilter()
         FocusArchiveEntry(entry)

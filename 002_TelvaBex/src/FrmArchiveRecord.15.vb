@@ -80,7 +80,7 @@ Partial Public Class FrmArchiveRecord
             End If
         Catch ex As Exception
             If sender Is MenuOpenExternal Then
-                SilaFailureDiagnostics.Capture(ex, "FrmArchiveRecord.ExportClicked", "", Nothing)
+                VelratoFailureDiagnostics.Capture(ex, "FrmArchiveRecord.ExportClicked", "", Nothing)
                 createCopy = DevExpress.XtraEditors.XtraMessageBox.Show("تعذر فتح الملف خارجيًا. قد لا يوجد برنامج مرتبط بهذا النوع أو منع ويندوز تشغيله." & vbCrLf & "هل تريد حفظ نسخة لاختيار البرنامج المناسب؟", "فتح خارجي", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = DialogResult.Yes
             Else
                 ShowError(ex)

@@ -20,7 +20,7 @@ Friend NotInheritable Class SilaArchiveRecordRow
         Me.Entry = entry
         FileName = entry.FileName
         FileType = entry.FileType
-        FileGroup = SilaArchiveGroups.Normalize(entry.FileGroup)
+        FileGroup = VelratoArchiveGroups.Normalize(entry.FileGroup)
         SavedAt = entry.SavedAt
         Status = entry.Status
         Me.Thumbnail = thumbnail

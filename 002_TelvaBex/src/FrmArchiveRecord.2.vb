@@ -69,7 +69,7 @@ Partial Public Class FrmArchiveRecord
 
     Private Function MatchesFilter(entry As SilaArchiveEntry) As Boolean
         ' Nothing means all folders. Only the entry's group is normalized before the comparison.
-        Return currentFilter Is Nothing OrElse SilaArchiveGroups.Normalize(entry.FileGroup) = currentFilter
+        Return currentFilter Is Nothing OrElse VelratoArchiveGroups.Normalize(entry.FileGroup) = currentFilter
     End Function
 
     Private Function FocusedEntry() As SilaArchiveEntry
@@ -140,7 +140,7 @@ Partial Public Class FrmArchiveRecord
 
     Private Function AddTargetFolder() As String
         ' New files go into the folder that is currently filtered.
-        Return If(currentFilter Is Nothing, "", SilaArchiveGroups.Normalize(currentFilter))
+        Return If(currentFilter Is Nothing, "", VelratoArchiveGroups.Normalize(currentFilter))
     End Function
 
     Friend Sub StageImage(source As Image)
@@ -151,7 +151,7 @@ Partial Public Class FrmArchiveRecord
         ' LegacyImage marks images staged outside a service archive. The entry stays pending, with
         ' IDNumber 0, until it is saved.
         Dim entry As New SilaArchiveEntry With {.FileName = Path.GetFileName(target), .FileType = ".png",
-                                                 .FileGroup = SilaArchiveGroups.Normalize(AddTargetFolder()),
+                                                 .FileGroup = VelratoArchiveGroups.Normalize(AddTargetFolder()),
                                                  .LocalPath = target, .LegacyImage = Not serviceArchiveEnabled, .SavedAt = DateTime.Now}
         entries.Add(entry)
         ApplyFilter()
@@ -169,7 +169,7 @@ Partial Public Class FrmArchiveRecord
             ' This local staging instance is disposed at the end of the block and is separate from
             ' the form's staging field.
             Using staging As New SilaArchiveStaging
-                Dim entry As SilaArchiveEntry = staging.Capture(SelectedFilePath, SilaArchiveGroups.Normalize(AddTargetFolder()))
+                Dim entry As SilaArchiveEntry = staging.Capture(SelectedFilePath, VelratoArchiveGroups.Normalize(AddTargetFolder()))
                 If serviceArchiveEnabled Then
                     If serviceReadOnly OrElse scopedService.IsArchiveReadOnly Then Throw New UnauthorizedAccessException("This service archive is read-only.")
                     ' 20 * 1024 * 1024 = 20,971,520 bytes. This is checked before the file is read

@@ -31,7 +31,7 @@ Partial Public Class FrmArchiveRecord
         ' decided are skipped on later calls.
         Dim pending = entries.Where(Function(file) file.IDNumber = 0 AndAlso Not file.PreparationChosen).ToList()
         If pending.Count = 0 Then Return
-        If VelratoArchivePreparePolicy.Automatic() Then
+        If SilaArchivePreparePolicy.Automatic() Then
             For Each item In pending
                 ' In automatic mode, every file is prepared except those the audio player
                 ' supports.
@@ -43,8 +43,8 @@ Partial Public Class FrmArchiveRecord
         ' The full-text check is passed as a function, so a connection opens only if the dialog
         ' calls it. Without a center store, a new store is created for it.
         Using dlg As New FrmArchivePrepareBatch(pending, Function()
-                                                             Using c = If(centerStore, VelratoArchiveCenterRuntime.CreateStore()).OpenConnection()
-                                                                 Return VelratoArchiveCenterSchema.FullTextAvailable(c)
+                                                             Using c = If(centerStore, SilaArchiveCenterRuntime.CreateStore()).OpenConnection()
+                                                                 Return SilaArchiveCenterSchema.FullTextAvailable(c)
                                                              End Using
                                                          End Function)
             ' Cancelling marks every pending file as chosen without preparation, so later calls do
@@ -78,7 +78,7 @@ Partial Public Class FrmArchiveRecord
         centerStore = store
         centerReference = reference
         ' The source key is adopted only when it matches a registered source definition.
-        If reference.Storage = SilaArchiveStorageKind.Source AndAlso VelratoArchiveSourceRegistry.Definitions().Any(Function(item) item.Key = reference.SourceKey) Then
+        If reference.Storage = SilaArchiveStorageKind.Source AndAlso SilaArchiveSourceRegistry.Definitions().Any(Function(item) item.Key = reference.SourceKey) Then
             ArchiveSourceKey = reference.SourceKey
         End If
         If reference.Storage = SilaArchiveStorageKind.General Then
@@ -137,7 +137,7 @@ Partial Public Class FrmArchiveRecord
         Dim allowed = centerStore.AllowedRecordFiles(centerReference)
         ' A file is kept only if the store allows its storage key and ID and it is not a license
         ' document.
-        Return rows.Where(Function(item) allowed(VelratoArchiveSourceRegistry.StorageKey(item.SourceKey, item.SheetName), item.IDNumber) AndAlso Not IsLicenseDocument(item)).ToList()
+        Return rows.Where(Function(item) allowed(SilaArchiveSourceRegistry.StorageKey(item.SourceKey, item.SheetName), item.IDNumber) AndAlso Not IsLicenseDocument(item)).ToList()
     End Function
     Private Shared Function CreateFolderNameComparer() As IComparer(Of String)
         Try

@@ -286,7 +286,7 @@ Partial Public Class FrmArchiveRecord
             EnsureContext(True)
             ' Without a center store, a new one is created for this session only and is not kept
             ' on the form.
-            Dim store = If(Me.centerStore, VelratoArchiveCenterRuntime.CreateStore())
+            Dim store = If(Me.centerStore, SilaArchiveCenterRuntime.CreateStore())
             ' Without a center reference, one is built from this record's document fields.
             ' ServiceID is Guid.Empty when no medical service is scoped.
             Dim reference = If(Me.centerReference,
@@ -297,7 +297,7 @@ Partial Public Class FrmArchiveRecord
                     .SourceKey = Me.ArchiveSourceKey,
                     .ServiceID = If(Me.scopedService Is Nothing, Guid.Empty, Me.scopedService.MedicalServiceID)
                 })
-            Dim session = VelratoArchiveAudioLauncher.Open(
+            Dim session = SilaArchiveAudioLauncher.Open(
                 store, reference, VelratoArchiveGroups.Normalize(Me.currentFilter),
                 Me.HeaderLabel.Text, Me, Me.scopedService)
             ' Saved recordings come back through RecordAudioSaved. The handler is attached only

@@ -133,7 +133,7 @@ Partial Public Class FrmArchiveRecord
         Catch ex As Exception
             groupsReady = False
             groupNames = entries.Select(Function(entry) entry.GroupName).Where(Function(name) Not String.IsNullOrWhiteSpace(name)).Distinct().ToList()
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmArchiveRecord.LoadGroupsAsync", "تعذر تجهيز إدارة المجلدات: " & ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmArchiveRecord.LoadGroupsAsync", "تعذر تجهيز إدارة المجلدات: " & ex.Message)
         End Try
         ' The filter is kept while any group or entry still uses it.
         If Not String.IsNullOrEmpty(currentFilter) AndAlso Not groupNames.Contains(currentFilter) AndAlso

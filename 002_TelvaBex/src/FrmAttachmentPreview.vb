@@ -67,7 +67,7 @@ Public Class FrmAttachmentPreview
                                    reference.FileName, info.FileName)
         ' Loading waits for Shown so the window appears first. Materialize is passed as a
         ' function, so staging is written only when the viewer calls it.
-        AddHandler Shown, Async Sub() Await viewer.ShowAsync(New VelratoArchivePreviewRequest() With {
+        AddHandler Shown, Async Sub() Await viewer.ShowAsync(New SilaArchivePreviewRequest() With {
             .FileName = caption,
             .Materialize = Function() store.Materialize(reference, fileStaging, False),
             .Caption = title})

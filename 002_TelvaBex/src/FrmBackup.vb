@@ -351,7 +351,7 @@ Public Class FrmBackup
     Private Sub frm_Backup_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         ' Only a plain Escape, with no modifier keys, can close the form, and SilaEscClose decides
         ' whether it does.
-        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             Me.Close()
         End If
     End Sub
@@ -417,7 +417,7 @@ Public Class FrmBackup
                 portableStatus.Text = "كلمة المرور غير صحيحة."
             End If
         Catch ex As Exception
-            If Not IsDisposed Then portableStatus.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmBackup.PortableBackupClick", ex.Message)
+            If Not IsDisposed Then portableStatus.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmBackup.PortableBackupClick", ex.Message)
         Finally
             If Not IsDisposed Then
                 portablePassword.Text = ""

@@ -167,7 +167,7 @@ Partial Public Class FrmBarcodeCreator
         report.Parameters("ItemName").Value = _hozmaPackage.DisplayItemName
         report.Parameters("PackageBarcode").Value = _hozmaPackage.PackageBarcode
         report.Parameters("SlabCount").Value = _hozmaPackage.SlabCount
-        report.Parameters("TotalArea").Value = VelratoHozmaPrintLogic.FormatArea(_hozmaPackage.TotalAreaSquareMeters)
+        report.Parameters("TotalArea").Value = SilaHozmaPrintLogic.FormatArea(_hozmaPackage.TotalAreaSquareMeters)
         Return report
     End Function
 
@@ -176,12 +176,12 @@ Partial Public Class FrmBarcodeCreator
         report.DataSource = _hozmaPackage.ToDetailsReportDataTable()
         ' The formatted name is split on NewLine. Only the first two lines reach the report: "A",
         ' "B", "C" gives ItemName "A" and ItemNameLine2 "B", and "C" is not shown.
-        Dim nameLines As String() = VelratoHozmaPrintLogic.FormatPortraitItemName(_hozmaPackage.DisplayItemName).Split(New String() {Environment.NewLine}, StringSplitOptions.None)
+        Dim nameLines As String() = SilaHozmaPrintLogic.FormatPortraitItemName(_hozmaPackage.DisplayItemName).Split(New String() {Environment.NewLine}, StringSplitOptions.None)
         report.Parameters("ItemName").Value = nameLines(0)
         ' A one-line name leaves the second report line empty.
         report.Parameters("ItemNameLine2").Value = If(nameLines.Length > 1, nameLines(1), String.Empty)
         report.Parameters("PackageBarcode").Value = _hozmaPackage.PackageBarcode
-        report.Parameters("TotalArea").Value = VelratoHozmaPrintLogic.FormatArea(_hozmaPackage.TotalAreaSquareMeters)
+        report.Parameters("TotalArea").Value = SilaHozmaPrintLogic.FormatArea(_hozmaPackage.TotalAreaSquareMeters)
         Return report
     End Function
 

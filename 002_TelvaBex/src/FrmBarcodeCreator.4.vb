@@ -93,7 +93,7 @@ Partial Public Class FrmBarcodeCreator
                             iflt &
                             " ORDER BY b.IDNumber ASC"
 
-                    TempFatoraDT = Await SilaReadOnlyDataLoader.
+                    TempFatoraDT = Await VelratoReadOnlyDataLoader.
                         ExecuteDataTableAsync(ssetFatora, 60, Nothing)
                 End If
 
@@ -147,7 +147,7 @@ Partial Public Class FrmBarcodeCreator
         IDNumber.Text = (0)
         Call OBJ.ClearControls(Me, "CLEAR")
         Dim dt As DataTable =
-            Await SilaReadOnlyDataLoader.
+            Await VelratoReadOnlyDataLoader.
                 ExecuteDataTableAsync("SELECT * FROM TblInfo", 30, Nothing)
 
         ' Same closed-form check after each await.
@@ -157,7 +157,7 @@ Partial Public Class FrmBarcodeCreator
             Titel.Text = dt.Rows(0)("Titel").ToString()
         End If
 
-        Dim dt2 As DataTable = Await SilaReadOnlyDataLoader.
+        Dim dt2 As DataTable = Await VelratoReadOnlyDataLoader.
                 ExecuteDataTableAsync("SELECT * FROM TblBarcodeCreator ORDER By IDNumber DESC", 30, Nothing)
 
         If Not IsDisposed AndAlso Not Disposing Then

@@ -28,7 +28,7 @@ Public Class FrmBranch
     Private selectedId As Long
 
     Private Function Cs() As String
-        Return SilaFinancialStatementsSchemaService.ResolveConnectionString(ConnectionString)
+        Return VelratoFinancialStatementsSchemaService.ResolveConnectionString(ConnectionString)
     End Function
 
     Private Shared Function CanOpen() As Boolean
@@ -64,7 +64,7 @@ Public Class FrmBranch
         End If
 
         ' مركز التكلفة الافتراضي يتطلب ترخيص مراكز التكلفة.
-        If Not SilaModuleAccessService.ScopeAvailable("CostCenters") Then
+        If Not VelratoModuleAccessService.ScopeAvailable("CostCenters") Then
             TreeCostName.Enabled = False
             TreeCostName.ToolTip = "يتطلب ترخيص مراكز التكلفة."
         End If
@@ -98,8 +98,8 @@ Public Class FrmBranch
             result = wizard.ShowDialog(Me)
         End Using
         ' حدّث نطاق الفروع وذاكرة الجلسة، ثم أعد قراءة الفروع.
-        SilaBranchScope.Invalidate()
-        SilaReadOnlyDataLoader.ClearSessionCache()
+        VelratoBranchScope.Invalidate()
+        VelratoReadOnlyDataLoader.ClearSessionCache()
         ReloadBranches(branchId)
         ' With an active branch session, OK gets the switch-branch hint. Yes, or OK without a
         ' session, gets the plain message.
@@ -116,14 +116,14 @@ Public Class FrmBranch
             wizard.ShowDialog(Me)
         End Using
         ' After migration only the scope is invalidated. The grid is not reloaded.
-        SilaBranchScope.Invalidate()
+        VelratoBranchScope.Invalidate()
     End Sub
 
     Private Sub BranchFormShown(sender As Object, e As EventArgs) Handles Me.Shown
         Try
             ' The schema is checked first. Picker mode skips the «Branches» permission, so other
             ' screens can offer a branch choice without it. Any failure here closes the form.
-            If Not SilaBranchService.SchemaReady(Cs()) Then
+            If Not VelratoBranchService.SchemaReady(Cs()) Then
                 Throw New System.InvalidOperationException("يلزم تطبيق تحديث قاعدة الشركة لإتاحة الفروع.")
             End If
 
@@ -150,7 +150,7 @@ Public Class FrmBranch
 
     Private Sub ReloadBranches(ByVal focusId As Long)
         ' The flag is true only outside picker mode, where hidden branches must still be editable.
-        Dim data = SilaBranchService.ReadBranches(Cs(), Not PickerMode)
+        Dim data = VelratoBranchService.ReadBranches(Cs(), Not PickerMode)
 
         ' وضع الاختيار: تظهر فقط الفروع المحددة بدل كل فروع الشركة.
         If PickerMode AndAlso PickerFilterIds IsNot Nothing Then
@@ -286,7 +286,7 @@ Public Class FrmBranch
                 Throw New System.UnauthorizedAccessException("عذرًا... ليس لديك صلاحية «الفروع».")
             End If
 
-            Dim record As New SilaBranchRecord() With {
+            Dim record As New VelratoBranchRecord() With {
                 .BranchID = selectedId,
                 .BranchNo = BranchNo.Text,
                 .BranchName = BranchName.Text,
@@ -305,7 +305,7 @@ Public Class FrmBranch
             ' The add-or-edit flag is captured before selectedId is overwritten with the saved id.
             Dim isAdd = (selectedId = 0)
             Dim operation = SaveStatus.BeginOperation()
-            Dim result = SilaBranchService.SaveBranch(Cs(), record, MedicalClinicalSql.UserNo())
+            Dim result = VelratoBranchService.SaveBranch(Cs(), record, MedicalClinicalSql.UserNo())
             selectedId = result.BranchID
             ' The service may assign the code when the field was left blank, so its value is
             ' written back.
@@ -317,8 +317,8 @@ Public Class FrmBranch
             SetUserHistory(0, result.BranchID, If(isAdd, "إضافة فرع", "تعديل فرع"), If(isAdd, "إضافة الفرع [ ", "تعديل بيانات الفرع [ ") & result.BranchID & " - " & savedName & " ]  عند الساعة: " & Now() & " ")
 
             ' The scope and session cache are cleared before the reload.
-            SilaBranchScope.Invalidate()
-            SilaReadOnlyDataLoader.ClearSessionCache()
+            VelratoBranchScope.Invalidate()
+            VelratoReadOnlyDataLoader.ClearSessionCache()
             ReloadBranches(result.BranchID)
 
             Dim message = "حُفظ الفرع «" & savedName & "» بالكود " & result.BranchNo & "."
@@ -330,7 +330,7 @@ Public Class FrmBranch
                 message &= " فُعِّل إعداد الفروع للشركة؛ حدّد لكل مستخدم فرعه من «المستخدمين»."
                 SetUserHistory(0, result.BranchID, "تفعيل الفروع", "تفعيل إعداد الفروع للشركة مع حفظ أول فرع عند الساعة: " & Now() & " ")
                 ' إعدادات الجلسة تغيّرت؛ اقرأها من جديد.
-                SilaReadOnlyDataLoader.ClearSessionCache()
+                VelratoReadOnlyDataLoader.ClearSessionCache()
             End If
             If result.LicenceBlockedEnable Then
                 message &= " لم يُفعَّل إعداد الفروع للشركة لأنه يحتاج ترخيص إدارة الفروع."
@@ -354,7 +354,7 @@ Public Class FrmBranch
                 End If
             End If
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranch.SaveBranchClick", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
@@ -376,15 +376,15 @@ Public Class FrmBranch
 
             ' selectedId is copied because NewBranch resets it to 0.
             Dim branchId = selectedId
-            SilaBranchService.DeleteBranch(Cs(), branchId, MedicalClinicalSql.UserNo())
-            SilaBranchScope.Invalidate()
+            VelratoBranchService.DeleteBranch(Cs(), branchId, MedicalClinicalSql.UserNo())
+            VelratoBranchScope.Invalidate()
             SetUserHistory(0, branchId, "حذف فرع", "حذف الفرع [ " & branchId & " - " & deletedName & " ]  عند الساعة: " & Now() & " ")
             ReloadBranches(0)
             NewBranch()
             ' This message replaces the new-record hint that NewBranch just set.
             StatusLabel.Text = "حُذف الفرع «" & deletedName & "»."
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranch.DeleteBranchClick", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
@@ -396,7 +396,7 @@ Public Class FrmBranch
             ReloadBranches(selectedId)
             StatusLabel.Text = "حُدِّثت قائمة الفروع."
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmBranch.RefreshBranches", ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmBranch.RefreshBranches", ex.Message)
         End Try
     End Sub
 
@@ -409,7 +409,7 @@ Public Class FrmBranch
             link.Component = Grid
             SilaGridPrint.PrepareRightToLeft(link)
             link.RightToLeftLayout = True
-            SilaReportFrame.Apply(link, BuildPrintFrame())
+            VelratoReportFrame.Apply(link, BuildPrintFrame())
 
             printing.ExportOptions.PrintPreview.DefaultFileName = "الفروع"
             link.CreateDocument()
@@ -422,7 +422,7 @@ Public Class FrmBranch
             End Using
             SetUserHistory(0, 0, "طباعة الفروع", "طباعة سجل الفروع عند الساعة: " & Now() & " ")
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranch.PrintBranchesClick", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
@@ -485,14 +485,14 @@ Public Class FrmBranch
     Private Sub PickerButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles _
         StoreName.ButtonClick, TreeCostName.ButtonClick, KhazenaName.ButtonClick, InterBranchName.ButtonClick
         Dim editor = CType(sender, ComboBoxEdit)
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
             ' The Click event that follows an editor-button press would open the picker again. The
             ' mark set here is consumed in PickerClick so that click is ignored.
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ClearPicker(editor, IdEditorOf(editor))
         ElseIf e IsNot Nothing AndAlso e.Button IsNot Nothing AndAlso e.Button.Kind = ButtonPredefines.Plus Then
             ' زر + ينشئ الحساب الجاري للفرع، ولا يفتح الاختيار بعده.
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             CreateInterBranchAccount()
         Else
             Pick(editor)
@@ -500,7 +500,7 @@ Public Class FrmBranch
     End Sub
 
     Private Sub PickerClick(sender As Object, e As EventArgs) Handles StoreName.Click, TreeCostName.Click, KhazenaName.Click, InterBranchName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
         Pick(CType(sender, ComboBoxEdit))
     End Sub
 

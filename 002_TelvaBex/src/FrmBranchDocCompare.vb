@@ -148,8 +148,8 @@ Public Class FrmBranchDocCompare
         ' A null or false Differs keeps the default look. Both views handle this event, so a
         ' differing field is tinted on both sides.
         If row Is Nothing OrElse IsDBNull(row("Differs")) OrElse Not Convert.ToBoolean(row("Differs")) Then Return
-        e.Appearance.BackColor = SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor, SilaWorkspaceThemeHelper.WarningColor, 0.22F)
-        SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+        e.Appearance.BackColor = VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, VelratoWorkspaceThemeHelper.WarningColor, 0.22F)
+        VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
     End Sub
 
     ''' <summary>The two columns of one field are one fact and never scroll apart; one scrollbar
@@ -252,7 +252,7 @@ Public Class FrmBranchDocCompare
             Bind(rows)
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             If IsDisposed Then Return
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmBranchDocCompare.LoadAsync", "تعذر قراءة النسختين. أعد المحاولة.")
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmBranchDocCompare.LoadAsync", "تعذر قراءة النسختين. أعد المحاولة.")
         End Try
     End Function
 
@@ -287,7 +287,7 @@ Public Class FrmBranchDocCompare
             StatusLabel.Text = stateText
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             If Not IsDisposed Then
-                StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmBranchDocCompare.ApplyButton_Click", "تعذر تطبيق نسخة الفرع. لم يُكتب شيء. أعد المحاولة.")
+                StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmBranchDocCompare.ApplyButton_Click", "تعذر تطبيق نسخة الفرع. لم يُكتب شيء. أعد المحاولة.")
             End If
         Finally
             ' _busy is cleared even after a successful close. Controls are updated only while the
@@ -322,7 +322,7 @@ Public Class FrmBranchDocCompare
             StatusLabel.Text = "لم يعد هذا الطلب ينتظر الاختيار. حدّث قائمة مركز المزامنة."
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             If Not IsDisposed Then
-                StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmBranchDocCompare.KeepButton_Click", "تعذر إبقاء نسخة الشركة. أعد المحاولة.")
+                StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmBranchDocCompare.KeepButton_Click", "تعذر إبقاء نسخة الشركة. أعد المحاولة.")
             End If
         Finally
             _busy = False

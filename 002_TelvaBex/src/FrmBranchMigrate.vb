@@ -78,7 +78,7 @@ Public Class FrmBranchMigrate
     End Sub
 
     Private Function Cs() As String
-        Return SilaFinancialStatementsSchemaService.ResolveConnectionString(ConnectionString)
+        Return VelratoFinancialStatementsSchemaService.ResolveConnectionString(ConnectionString)
     End Function
 
     ''' <summary>
@@ -97,13 +97,13 @@ Public Class FrmBranchMigrate
     Private Sub MigrateLoad(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
             ' The schema check comes first, because reading branches needs the branch tables.
-            If Not SilaBranchService.SchemaReady(Cs()) Then
+            If Not VelratoBranchService.SchemaReady(Cs()) Then
                 Throw New InvalidOperationException("يلزم تطبيق تحديث قاعدة الشركة لإتاحة الفروع.")
             End If
             If Not CanUse() Then
                 Throw New UnauthorizedAccessException("عذرًا... هذه الأداة للمدير أو لمن يملك «الفروع» و«إظهار مستندات كل الفروع» و«تعديل الحركات».")
             End If
-            Dim branches As DataTable = SilaBranchService.ReadBranches(Cs(), True)
+            Dim branches As DataTable = VelratoBranchService.ReadBranches(Cs(), True)
             ' With no branches, the lookup would have nothing to offer, so the form closes.
             If branches.Rows.Count = 0 Then
                 Throw New InvalidOperationException("أنشئ الفروع أولًا من «الفروع».")
@@ -125,7 +125,7 @@ Public Class FrmBranchMigrate
     ''' centres with Del set are excluded, and null numbers and names become empty text.
     ''' </summary>
     Private Function LoadMapping(branches As DataTable) As DataTable
-        Dim table As DataTable = SilaReadOnlyDataLoader.ExecuteDataTable(
+        Dim table As DataTable = VelratoReadOnlyDataLoader.ExecuteDataTable(
             "SELECT TreeCostID, ISNULL(TreeCostNo,N'') AS TreeCostNo, ISNULL(TreeCostName,N'') AS TreeCostName FROM TblTreeCost WHERE ISNULL(Del,0)=0 ORDER BY TreeCostID", 30)
         table.Columns.Add("BranchID", GetType(Long))
         For Each cost As DataRow In table.Rows
@@ -197,7 +197,7 @@ Public Class FrmBranchMigrate
             Me.Cursor = Cursors.WaitCursor
             RunPreview()
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranchMigrate.PreviewClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         Finally
             Me.Cursor = Cursors.Default
@@ -265,7 +265,7 @@ Public Class FrmBranchMigrate
             ' until it returns.
             StatusLabel.Refresh()
             Dim result As VelratoBranchMigrationResult = SilaBranchReportsService.ExecuteMigration(Cs(), map, PeriodFrom(), PeriodTo(), MedicalClinicalSql.UserNo(), "")
-            SilaBranchScope.Invalidate()
+            VelratoBranchScope.Invalidate()
             TelvaBexModule.SetUserHistory(0, result.RunID, "نسخ الفرع من مراكز التكلفة", "نسخ الفرع على [ " & result.RowsAffected & " ] صفًا، العملية [ " & result.RunID & " ]،" & " النسخة الاحتياطية [ " & result.BackupPath & " ] عند الساعة: " & Now & " ")
 
             ' Clearing the key forces a fresh preview before the next execute, because the rows
@@ -274,7 +274,7 @@ Public Class FrmBranchMigrate
             PreviewGrid.DataSource = SilaBranchReportsService.NewPreviewTable()
             StatusLabel.Text = "تم: كُتب الفرع على " & result.RowsAffected.ToString("#,##0", CultureInfo.InvariantCulture) & " صفًا (العملية " & result.RunID.ToString(CultureInfo.InvariantCulture) & "). النسخة الاحتياطية: " & result.BackupPath
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranchMigrate.ExecuteClick", Me, "لم يُنسخ شيء: " & ex.Message, MessageBoxIcon.Exclamation, "")
         Finally
             Me.Cursor = Cursors.Default
@@ -299,7 +299,7 @@ Public Class FrmBranchMigrate
 
             Me.Cursor = Cursors.WaitCursor
             Dim restored As Long = SilaBranchReportsService.UndoMigration(Cs(), runID, MedicalClinicalSql.UserNo())
-            SilaBranchScope.Invalidate()
+            VelratoBranchScope.Invalidate()
             TelvaBexModule.SetUserHistory(0, runID, "تراجع عن نسخ الفرع", "التراجع عن عملية نسخ الفرع [ " & runID & " ] وإعادة [ " & restored & " ] صفًا بلا فرع عند الساعة: " & Now & " ")
 
             ' Same reason as after execute: the counts from any earlier preview are stale once
@@ -307,7 +307,7 @@ Public Class FrmBranchMigrate
             _previewKey = ""
             StatusLabel.Text = "تم التراجع: عاد " & restored.ToString("#,##0", CultureInfo.InvariantCulture) & " صفًا بلا فرع."
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranchMigrate.UndoClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         Finally
             Me.Cursor = Cursors.Default

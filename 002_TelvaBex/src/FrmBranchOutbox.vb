@@ -69,8 +69,8 @@ Public Class FrmBranchOutbox
         Get
             ' The profile stored for DataBaseName is used only when the open database is not the
             ' branch's. Otherwise, or when no profile loads, the connected data source is used.
-            If Not SilaBranchMode.IsBranchDatabase AndAlso SilaBranchProfileStore.HasAny() Then
-                Dim profile = SilaBranchProfileStore.TryLoad(Convert.ToString(DataBaseName))
+            If Not SilaBranchMode.IsBranchDatabase AndAlso VelratoBranchProfileStore.HasAny() Then
+                Dim profile = VelratoBranchProfileStore.TryLoad(Convert.ToString(DataBaseName))
                 If profile IsNot Nothing Then
                     Return profile.ConnectionString(15)
                 End If
@@ -83,7 +83,7 @@ Public Class FrmBranchOutbox
         ' Outside a branch database, with no stored profile and no counts seam, there is nothing
         ' to show, so the screen closes in Load.
         If Not SilaBranchMode.IsBranchDatabase AndAlso ReadCountsOverride Is Nothing AndAlso
-           Not SilaBranchProfileStore.HasAny() Then
+           Not VelratoBranchProfileStore.HasAny() Then
             Close()
             Return
         End If
@@ -122,8 +122,8 @@ Public Class FrmBranchOutbox
     ''' Shows the sync row only on a configured branch and reads the always-local mode.
     ''' </summary>
     Private Sub LoadMode()
-        Dim profile = If(SilaBranchProfileStore.HasAny(),
-                         SilaBranchProfileStore.TryLoad(SilaBranchSync.CurrentCompanyKey()), Nothing)
+        Dim profile = If(VelratoBranchProfileStore.HasAny(),
+                         VelratoBranchProfileStore.TryLoad(VelratoBranchSync.CurrentCompanyKey()), Nothing)
         ' A sync or mode-read test seam counts as a configured branch, so the row shows without a
         ' stored profile.
         Dim configured = profile IsNot Nothing OrElse SyncOverride IsNot Nothing OrElse ModeReadOverride IsNot Nothing
@@ -148,8 +148,8 @@ Public Class FrmBranchOutbox
     ''' </summary>
     Private Function IsAlwaysLocalNow() As Boolean
         If ModeReadOverride IsNot Nothing Then Return ModeReadOverride.Invoke()
-        If Not SilaBranchProfileStore.HasAny() Then Return False
-        Dim profile = SilaBranchProfileStore.TryLoad(SilaBranchSync.CurrentCompanyKey())
+        If Not VelratoBranchProfileStore.HasAny() Then Return False
+        Dim profile = VelratoBranchProfileStore.TryLoad(VelratoBranchSync.CurrentCompanyKey())
         Return profile IsNot Nothing AndAlso profile.AlwaysLocal
     End Function
 
@@ -166,7 +166,7 @@ Public Class FrmBranchOutbox
         Dim [on] = AlwaysLocalToggle.IsOn
         Dim saved = If(ModeWriteOverride IsNot Nothing,
                        ModeWriteOverride.Invoke([on]),
-                       SilaBranchProfileStore.SetAlwaysLocal(SilaBranchSync.CurrentCompanyKey(), [on]))
+                       VelratoBranchProfileStore.SetAlwaysLocal(VelratoBranchSync.CurrentCompanyKey(), [on]))
         If Not saved Then
             ' The switch is flipped back under _modeLoading so the revert does not trigger a
             ' second save.
@@ -194,7 +194,7 @@ Public Class FrmBranchOutbox
         Else
             ' The session owner is the first main window still open, or Nothing when none is.
             Dim owner = Application.OpenForms.OfType(Of FrmMain)().FirstOrDefault(Function(f) Not f.IsDisposed)
-            work = SilaBranchSync.RunWithSessionAsync(
+            work = VelratoBranchSync.RunWithSessionAsync(
                 owner, Me, Sub(text)
                                ' Progress lines come from the sync's own thread and are posted to
                                ' the status line. They are dropped once the form is disposed.
@@ -290,7 +290,7 @@ Public Class FrmBranchOutbox
                          If linkLost AndAlso Not SilaBranchMailboxSettings.Enabled(connectionString) Then
                              Return -1
                          End If
-                         Return SilaBranchOutboxUpload.ReadAnswersIfWaiting(connectionString)
+                         Return VelratoBranchOutboxUpload.ReadAnswersIfWaiting(connectionString)
                      End Function).ContinueWith(Sub(done)
                                                     Try
                                                         ' Zero or less means no answers were applied, so no
@@ -380,7 +380,7 @@ Public Class FrmBranchOutbox
                           "بقي " & counts.Unsettled.ToString("N0", Globalization.CultureInfo.CurrentCulture) &
                           " من عمل الفرع لم يصل إلى الشركة بعد.",
                           "كل شيء وصل إلى الشركة؛ يمكن تحديث الفرع من الشركة.")
-        Dim migration = SilaBranchMigration.CurrentLine
+        Dim migration = VelratoBranchMigration.CurrentLine
         ' An action line carried from a command wins over the headline. The migration line is
         ' appended only when non-empty.
         StatusLine.Text = If(_actionLine,
@@ -542,26 +542,26 @@ Public Class FrmBranchOutbox
                         .DocumentType_Sheet = row.Sheet,
                         .SelectedFatoraID = row.DocumentId,
                         .Text = row.KindName}
-                    SilaFormPlacement.CenterOnOwner(receipt, Me, False)
+                    VelratoFormPlacement.CenterOnOwner(receipt, Me, False)
                     receipt.Show(Me)
                 Case "E"
                     Dim voucher = New FrmEsal() With {
                         .DocumentType_Sheet = row.Sheet,
                         .SelectedEsalID = row.DocumentId}
-                    SilaFormPlacement.CenterOnOwner(voucher, Me, False)
+                    VelratoFormPlacement.CenterOnOwner(voucher, Me, False)
                     voucher.Show(Me)
                 Case "Q"
                     Dim invoice = New FrmQaidMaly() With {
                         .FormType_Number = If(row.Kind > 0, row.Kind, 11),
                         .DocumentType_Sheet = row.Sheet,
                         .SelectedQaidID = row.KeyId}
-                    SilaFormPlacement.CenterOnOwner(invoice, Me, False)
+                    VelratoFormPlacement.CenterOnOwner(invoice, Me, False)
                     invoice.Show(Me)
                 Case "T"
                     Dim journal = New FrmFinancialVoucher() With {
                         .DocumentType_Sheet = row.Sheet,
                         .SelectedFinancialTxnID = row.DocumentId}
-                    SilaFormPlacement.CenterOnOwner(journal, Me, False)
+                    VelratoFormPlacement.CenterOnOwner(journal, Me, False)
                     journal.Show(Me)
                 Case "I"
                     Using itemCard As New FrmItem With {.SelectedItemID = row.KeyId}
@@ -673,13 +673,13 @@ Public Class FrmBranchOutbox
             Dim family = row.Family
             Dim keyId = row.KeyId
             ' A negative user number is sent as 0.
-            Dim actor = Math.Max(0L, SilaWorkspaceAuthorizationService.CurrentUserNumber())
+            Dim actor = Math.Max(0L, VelratoWorkspaceAuthorizationService.CurrentUserNumber())
             work = Task.Run(Function()
                                 Dim line As String = String.Empty
                                 ' The store is disposed when the release returns. When it cannot
                                 ' be opened, the result is "store_busy", the same code the release
                                 ' itself may give.
-                                Using store = SilaBranchOutboxUpload.TryOpenOutboxStore(connectionString, line)
+                                Using store = VelratoBranchOutboxUpload.TryOpenOutboxStore(connectionString, line)
                                     If store Is Nothing Then Return "store_busy"
                                     Return SilaBranchOutbox.Release(connectionString, store, family, keyId, actor)
                                 End Using
@@ -749,7 +749,7 @@ Public Class FrmBranchOutbox
             work = SendOverride.Invoke()
         Else
             Dim connectionString = BranchConnection
-            work = Task.Run(Function() SilaBranchOutboxUpload.SendNow(connectionString))
+            work = Task.Run(Function() VelratoBranchOutboxUpload.SendNow(connectionString))
         End If
         ArmBusy("يُرسل العمل إلى الشركة…")
         work.ContinueWith(Sub(done)
@@ -813,7 +813,7 @@ Public Class FrmBranchOutbox
             work = RefreshNowOverride.Invoke()
         Else
             Dim connectionString = BranchConnection
-            work = Task.Run(Function() SilaBranchLocalCopyService.RefreshNow(connectionString, Nothing, Threading.CancellationToken.None))
+            work = Task.Run(Function() VelratoBranchLocalCopyService.RefreshNow(connectionString, Nothing, Threading.CancellationToken.None))
         End If
         ArmBusy("يُطلب تحديث النسخة المحلية من الشركة…")
         work.ContinueWith(Sub(done)
@@ -853,7 +853,7 @@ Public Class FrmBranchOutbox
                 Dim connectionString = BranchConnection
                 work = Task.Run(Function()
                                     Dim line As String = String.Empty
-                                    Return SilaBranchOutboxUpload.ExportToFile(connectionString, folder, line)
+                                    Return VelratoBranchOutboxUpload.ExportToFile(connectionString, folder, line)
                                 End Function)
             End If
             ArmBusy("يُكتب ملف المزامنة…")
@@ -890,7 +890,7 @@ Public Class FrmBranchOutbox
     ''' </summary>
     Private Sub LinkButton_Click(sender As Object, e As EventArgs) Handles LinkButton.Click
         Using wizard As New FrmBranchOutboxLink()
-            wizard.StoreFolder = SilaBranchOutboxUpload.StoreFolderFor(BranchConnection)
+            wizard.StoreFolder = VelratoBranchOutboxUpload.StoreFolderFor(BranchConnection)
             wizard.ShowDialog(Me)
         End Using
     End Sub

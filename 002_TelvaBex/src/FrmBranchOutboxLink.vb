@@ -88,7 +88,7 @@ Public Class FrmBranchOutboxLink
 
         ' الاختبار شبكة؛ يُركن إلى مسعى خلفي ويُعاد المسك إلى واجهة المسار.
 
-        Task.Run(Function() VelratoBranchCompanyLink.TestConnection(_data)).ContinueWith(
+        Task.Run(Function() SilaBranchCompanyLink.TestConnection(_data)).ContinueWith(
             Sub(done)
 
                 ' Result is read only when the task neither faulted nor was cancelled, because

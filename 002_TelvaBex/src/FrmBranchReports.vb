@@ -17,7 +17,7 @@ Public Class FrmBranchReports
     Private _shell As SilaReportShellBinder
 
     Private Function Cs() As String
-        Return SilaFinancialStatementsSchemaService.ResolveConnectionString(ConnectionString)
+        Return VelratoFinancialStatementsSchemaService.ResolveConnectionString(ConnectionString)
     End Function
 
     Private Sub ReportsLoad(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -26,7 +26,7 @@ Public Class FrmBranchReports
         Try
             ' The checks run in this order, so a missing schema is reported before a missing
             ' permission.
-            If Not SilaBranchService.SchemaReady(Cs()) Then Throw New InvalidOperationException("يلزم تطبيق تحديث قاعدة الشركة لإتاحة الفروع.")
+            If Not VelratoBranchService.SchemaReady(Cs()) Then Throw New InvalidOperationException("يلزم تطبيق تحديث قاعدة الشركة لإتاحة الفروع.")
             If Not SilaPermissionEvaluator.CanExecuteLegacyField("BarBranchReports", False) Then Throw New UnauthorizedAccessException("عذرًا... ليس لديك صلاحية «تقارير الفروع».")
             If Not SilaBranchSession.Active() Then Throw New InvalidOperationException("الفروع غير مفعّلة لهذه الشركة؛ أنشئ الفروع من «الفروع» أولًا.")
 
@@ -97,7 +97,7 @@ Public Class FrmBranchReports
             End If
 
             ' Both reports are limited to the same set of branches allowed for the user.
-            Dim allowed As HashSet(Of Long) = SilaBranchScope.AllowedForPicker()
+            Dim allowed As HashSet(Of Long) = VelratoBranchScope.AllowedForPicker()
 
             If ReconcileSelected() Then
                 ' Reconciliation uses the end date only; balances run up to it.
@@ -127,7 +127,7 @@ Public Class FrmBranchReports
             ' first.
             TelvaBexModule.SetUserHistory(0, 0, "عرض تقرير", "عرض [ " & Me.Text & " - " & Tabs.SelectedTabPage.Text & " ]  عند الساعة: " & CStr(Now) & " ")
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranchReports.SearchClick", Me, ex.Message, MessageBoxIcon.Warning, "")
         Finally
             Cursor = Cursors.Default
@@ -160,7 +160,7 @@ Public Class FrmBranchReports
             composite.Component = grid
             SilaGridPrint.PrepareRightToLeft(composite)
             composite.RightToLeftLayout = True
-            SilaReportFrame.Apply(composite, BuildPrintFrame())
+            VelratoReportFrame.Apply(composite, BuildPrintFrame())
             ps.ExportOptions.PrintPreview.DefaultFileName = title
             composite.CreateDocument()
 
@@ -173,7 +173,7 @@ Public Class FrmBranchReports
 
             TelvaBexModule.SetUserHistory(0, 0, "طباعة تقرير", "طباعة [ " & title & " ]  عند الساعة: " & CStr(Now) & " ")
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmBranchReports.PrintClick", ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmBranchReports.PrintClick", ex.Message)
         End Try
     End Sub
 

@@ -42,7 +42,7 @@ Partial Public Class FrmBranchServerSetup
     End Sub
 
     Private Sub FrmBranchServerSetup_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        VelratoBranchServerHooks.EnsureComposed(True)
+        SilaBranchServerHooks.EnsureComposed(True)
         Dim runner As VelratoBranchServerMachine.RunAsRunner = TryCast(ElevatedRunner, VelratoBranchServerMachine.RunAsRunner)
         If runner IsNot Nothing Then
             ' The runner receives this form's window handle, so the form must be created before
@@ -475,9 +475,9 @@ Partial Public Class FrmBranchServerSetup
     End Sub
 
     Private Shared Function ExecLogin(serverCs As String, loginName As String, password As String) As Boolean
-        Using conn As New SqlConnection(VelratoBranchSeedService.MasterConnection(serverCs))
+        Using conn As New SqlConnection(SilaBranchSeedService.MasterConnection(serverCs))
             conn.Open()
-            Using cmd As New SqlCommand(VelratoBranchSeedService.BuildLoginSql(loginName, password), conn) With {.CommandTimeout = 60}
+            Using cmd As New SqlCommand(SilaBranchSeedService.BuildLoginSql(loginName, password), conn) With {.CommandTimeout = 60}
                 cmd.ExecuteNonQuery()
             End Using
         End Using
@@ -488,16 +488,16 @@ Partial Public Class FrmBranchServerSetup
 
     Private Shared Sub MapBranchLogin(serverCs As String, database As String, loginName As String)
         ' Unlike ExecLogin, which runs against master, this runs inside the target database.
-        Using conn As New SqlConnection(VelratoBranchSeedService.DatabaseConnection(serverCs, database))
+        Using conn As New SqlConnection(SilaBranchSeedService.DatabaseConnection(serverCs, database))
             conn.Open()
-            Using cmd As New SqlCommand(VelratoBranchSeedService.BuildLoginUserSql(loginName), conn) With {.CommandTimeout = 60}
+            Using cmd As New SqlCommand(SilaBranchSeedService.BuildLoginUserSql(loginName), conn) With {.CommandTimeout = 60}
                 cmd.ExecuteNonQuery()
             End Using
         End Using
     End Sub
 
     Private Shared Function DatabaseExists(serverCs As String, database As String) As Boolean
-        Using conn As New SqlConnection(VelratoBranchSeedService.MasterConnection(serverCs))
+        Using conn As New SqlConnection(SilaBranchSeedService.MasterConnection(serverCs))
             conn.Open()
             Using cmd As New SqlCommand("SELECT DB_ID(@d)", conn) With {.CommandTimeout = 30}
                 ' A length of 128 matches the sysname limit for database names. DB_ID returns NULL

@@ -19,7 +19,7 @@ Partial Public Class FrmBranchServerSetup
 
         If ServerName.Text.Trim() = String.Empty Then
             ' With no server name, an empty set of facts is evaluated and nothing is contacted.
-            _report = SilaBranchServerMachine.Evaluate(New SilaBranchMachineFacts(), 0, 0, 0)
+            _report = VelratoBranchServerMachine.Evaluate(New VelratoBranchMachineFacts(), 0, 0, 0)
         Else
             ' The lambda captures locals, so later changes to the form fields do not reach the
             ' running check.
@@ -27,7 +27,7 @@ Partial Public Class FrmBranchServerSetup
             Dim targetDatabase = TestTargetDatabase
             _report = Await RunAsync("يُفحص هذا الجهاز…",
                                      Function(refresh As Action(Of String))
-                                         Return SilaBranchServerMachine.Evaluate(
+                                         Return VelratoBranchServerMachine.Evaluate(
                                              BranchMachineSetups.Facts(server), 0)
                                      End Function)
         End If
@@ -130,7 +130,7 @@ Partial Public Class FrmBranchServerSetup
 
         ' A chosen file must exist and be a usable SQL Server installer.
         If installerPath <> String.Empty Then
-            Dim badInstaller = SilaBranchServerMachine.DescribeInstallerFile(installerPath)
+            Dim badInstaller = VelratoBranchServerMachine.DescribeInstallerFile(installerPath)
             ' Existence is checked only after the installer check finds nothing wrong, so that
             ' check's own message takes priority.
             If badInstaller = String.Empty AndAlso Not File.Exists(installerPath) Then
@@ -142,14 +142,14 @@ Partial Public Class FrmBranchServerSetup
             End If
         End If
 
-        Dim facts As SilaBranchMachineFacts = If(_report Is Nothing, Nothing, _report.Facts)
+        Dim facts As VelratoBranchMachineFacts = If(_report Is Nothing, Nothing, _report.Facts)
         Dim connected = facts IsNot Nothing AndAlso facts.Connected
         If installerPath = String.Empty AndAlso Not connected Then
             Notice("لم يُعثر على ملف تثبيت SQL Server. ضع الفلاشة التي عليها الملف أو اخترْه بالزر.", True)
             Return
         End If
 
-        Dim plan As New SilaBranchPreparePlan() With {
+        Dim plan As New VelratoBranchPreparePlan() With {
             .InstallerFile = installerPath,
             .WindowsAdministrator = WindowsIdentity.GetCurrent().Name
         }
@@ -183,7 +183,7 @@ Partial Public Class FrmBranchServerSetup
         ' The runner is taken before the work starts, so the lambda does not read the form.
         Dim asAdministrator = ElevatedRunner
         Dim prepared = Await RunAsync("يُجهَّز هذا الجهاز…",
-            Function(reply As Action(Of String)) SilaBranchServerMachine.Prepare(asAdministrator, plan, reply))
+            Function(reply As Action(Of String)) VelratoBranchServerMachine.Prepare(asAdministrator, plan, reply))
 
         ' A freshly installed engine becomes the engine of this screen.
         If prepared.Ok AndAlso installerPath <> String.Empty Then

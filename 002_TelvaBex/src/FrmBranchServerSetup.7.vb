@@ -37,13 +37,13 @@ Partial Public Class FrmBranchServerSetup
         Dim databaseName = LocalDatabaseName()
         Dim machineLogin = BranchLoginName()
         ' A new password is made on every run and ends up in the local copy entry built below.
-        Dim machinePassword = SilaBranchServerMachine.NewPassword(24)
+        Dim machinePassword = VelratoBranchServerMachine.NewPassword(24)
         ' With TCP disabled the port is empty, so both instance paths below come out the same.
         Dim port = If(facts.TcpEnabled, facts.TcpPort, String.Empty)
         ' The instance path without a port is kept in the machine's profile; the path with
         ' the port, when TCP is enabled, is the one shown and recorded for the local copy.
-        Dim instancePath = SilaBranchServerMachine.DataSourceForPcs(facts.MachineName, facts.InstanceName, String.Empty)
-        Dim localInstancePath = SilaBranchServerMachine.DataSourceForPcs(facts.MachineName, facts.InstanceName, port)
+        Dim instancePath = VelratoBranchServerMachine.DataSourceForPcs(facts.MachineName, facts.InstanceName, String.Empty)
+        Dim localInstancePath = VelratoBranchServerMachine.DataSourceForPcs(facts.MachineName, facts.InstanceName, port)
         Dim isConfigured As Boolean = _profile IsNot Nothing AndAlso _profile.IsServerPc
         Dim seeded = _serverSeeded.HasValue AndAlso _serverSeeded.Value
         Dim row = _existingRow
@@ -58,7 +58,7 @@ Partial Public Class FrmBranchServerSetup
                 Say("لم يتغير شيء.") : Return
             End If
             Dim oldReset = ResetOptions(companyDatabase)
-            Dim reset = Await RunAsync(Of VelratoBranchResetResult)("تُحفظ النسخة القديمة ثم تُزال…", Function(say) SilaBranchServerMachine.Reset(oldReset, say))
+            Dim reset = Await RunAsync(Of VelratoBranchResetResult)("تُحفظ النسخة القديمة ثم تُزال…", Function(say) VelratoBranchServerMachine.Reset(oldReset, say))
             ' The profile is dropped right after the reset, so it stays cleared even if the unlink
             ' below fails.
             _profile = Nothing

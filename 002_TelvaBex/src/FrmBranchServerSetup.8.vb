@@ -24,7 +24,7 @@ Partial Public Class FrmBranchServerSetup
 
         Dim gateEx = Await RunAsync(Of Tuple(Of Boolean, String))("يُفحص ما لم يُرسل من مستندات الفرع…",
             Function(report)
-                Return SilaBranchServerMachine.StopOfflineGate(db)
+                Return VelratoBranchServerMachine.StopOfflineGate(db)
             End Function)
         If Not gateEx.Item1 Then
             ' An empty gate reason falls back to SilaBranchSeedService.PendingSentence(1).
@@ -64,7 +64,7 @@ Partial Public Class FrmBranchServerSetup
 
         Dim stopped = Await RunAsync(Of Boolean)("يُوقف العمل دون اتصال لهذا الفرع…",
             Function(report)
-                Return SilaBranchServerMachine.StopOffline(db, removeRegistry, removeProfile, reconfigureService)
+                Return VelratoBranchServerMachine.StopOffline(db, removeRegistry, removeProfile, reconfigureService)
             End Function)
         If Not stopped Then Return
 
@@ -73,7 +73,7 @@ Partial Public Class FrmBranchServerSetup
         _done = False
         Dim removed = Await RunAsync(Of Integer)(Nothing,
             Function(report)
-                Return SilaBranchServerMachine.RemoveBackgroundTask()
+                Return VelratoBranchServerMachine.RemoveBackgroundTask()
             End Function)
 
         ShowSteps("ينتظر", "ينتظر", "ينتظر", "ينتظر")

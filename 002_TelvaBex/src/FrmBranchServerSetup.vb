@@ -108,7 +108,7 @@ Partial Public Class FrmBranchServerSetup
     ''' Every delegate below defaults to the real implementation and can be swapped before the form
     ''' runs; replace them together with the state they touch so reads and writes stay consistent.
     ''' </summary>
-    Friend Property ElevatedRunner As ISilaBranchElevatedRunner = New SilaBranchServerMachine.RunAsRunner()
+    Friend Property ElevatedRunner As ISilaBranchElevatedRunner = New VelratoBranchServerMachine.RunAsRunner()
     Friend Property TestTargetDatabase As String = String.Empty
     Friend Property TestRegistryDatabase As String = String.Empty
     Friend Property TestWorkFolder As String = String.Empty
@@ -124,9 +124,9 @@ Partial Public Class FrmBranchServerSetup
     ''' </summary>
     Friend Property MainDeviceMarkReader As Func(Of Boolean) = Function() My.Settings.IsMainServer
     Friend Property MainDeviceKeeper As Action = AddressOf KeepMainDeviceMark
-    Friend Property BranchOnlyMarkReader As Func(Of Boolean) = AddressOf SilaServicePaths.BranchOnlyMarked
-    Friend Property MainDeviceReleaser As Func(Of Boolean) = AddressOf SilaBranchMigration.ReleaseMainMarkOfBranchPc
-    Friend Property ServiceIdentityGranter As Func(Of String, Boolean) = AddressOf SilaBranchRemoteCopy.GrantServiceIdentity
+    Friend Property BranchOnlyMarkReader As Func(Of Boolean) = AddressOf VelratoServicePaths.BranchOnlyMarked
+    Friend Property MainDeviceReleaser As Func(Of Boolean) = AddressOf VelratoBranchMigration.ReleaseMainMarkOfBranchPc
+    Friend Property ServiceIdentityGranter As Func(Of String, Boolean) = AddressOf VelratoBranchRemoteCopy.GrantServiceIdentity
     Friend Property ServiceReconfigurer As Func(Of Integer) = AddressOf ReconfigureService
     Friend Property CompanyLinkAdopter As Func(Of String, SilaBranchCompanyLinkResult) = AddressOf SilaBranchCompanyLink.TryAdopt
     Friend Property CompanyConnectionReader As Func(Of String) = AddressOf ReadCompanyConnection
@@ -136,7 +136,7 @@ Partial Public Class FrmBranchServerSetup
     Friend Property ExistingCopyVerdict As SilaBranchBinding.Verdict = SilaBranchBinding.Verdict.Unknown
     Friend Property OpenCompanyReader As Func(Of String) = AddressOf ReadOpenCompany
     Friend Property SessionBranchReader As Func(Of Long) = AddressOf ReadSessionBranch
-    Friend Property RemoteCopyRunner As Func(Of String, SilaBranchLocalProfile, IProgress(Of String), System.Threading.CancellationToken, VelratoBranchRemoteCopyResult) = AddressOf SilaBranchRemoteCopy.PullAndRefresh
+    Friend Property RemoteCopyRunner As Func(Of String, SilaBranchLocalProfile, IProgress(Of String), System.Threading.CancellationToken, VelratoBranchRemoteCopyResult) = AddressOf VelratoBranchRemoteCopy.PullAndRefresh
     ''' <summary>
     ''' Cloud state is read when invoked, so each check sees the current value.
     ''' </summary>
@@ -145,14 +145,14 @@ Partial Public Class FrmBranchServerSetup
     ''' A lambda rather than AddressOf, so SilaBranchRemoteCopy.CloudDeviceRegistrar is read on
     ''' every call and a later reassignment of it is still picked up.
     ''' </summary>
-    Friend Property CloudDeviceRegistrar As Func(Of String, Long, System.Threading.CancellationToken, VelratoBranchCloudDeviceData) = Function(database, branchId, token) SilaBranchRemoteCopy.CloudDeviceRegistrar.Invoke(database, branchId, token)
-    Friend Property CloudDeviceRemover As Func(Of String, Boolean) = AddressOf SilaBranchRemoteCopy.RemoveCloudDevice
-    Friend Property ProfileLoader As Func(Of String, SilaBranchLocalProfile) = AddressOf SilaBranchProfileStore.TryLoad
-    Friend Property ProfileSaver As Action(Of SilaBranchLocalProfile, String) = AddressOf SilaBranchProfileStore.Save
-    Friend Property ProfileRemover As Action(Of String) = AddressOf SilaBranchProfileStore.Remove
-    Friend Property ModeWriter As Func(Of String, Boolean, Boolean) = AddressOf SilaBranchProfileStore.SetAlwaysLocal
-    Friend Property RegistryWriter As Action(Of String, VelratoBranchLocalCopyEntry) = AddressOf SilaBranchLocalCopyRegistry.Register
-    Friend Property RegistryRemover As Func(Of String, Integer, Integer) = AddressOf SilaBranchLocalCopyRegistry.Unregister
+    Friend Property CloudDeviceRegistrar As Func(Of String, Long, System.Threading.CancellationToken, VelratoBranchCloudDeviceData) = Function(database, branchId, token) VelratoBranchRemoteCopy.CloudDeviceRegistrar.Invoke(database, branchId, token)
+    Friend Property CloudDeviceRemover As Func(Of String, Boolean) = AddressOf VelratoBranchRemoteCopy.RemoveCloudDevice
+    Friend Property ProfileLoader As Func(Of String, SilaBranchLocalProfile) = AddressOf VelratoBranchProfileStore.TryLoad
+    Friend Property ProfileSaver As Action(Of SilaBranchLocalProfile, String) = AddressOf VelratoBranchProfileStore.Save
+    Friend Property ProfileRemover As Action(Of String) = AddressOf VelratoBranchProfileStore.Remove
+    Friend Property ModeWriter As Func(Of String, Boolean, Boolean) = AddressOf VelratoBranchProfileStore.SetAlwaysLocal
+    Friend Property RegistryWriter As Action(Of String, VelratoBranchLocalCopyEntry) = AddressOf VelratoBranchLocalCopyRegistry.Register
+    Friend Property RegistryRemover As Func(Of String, Integer, Integer) = AddressOf VelratoBranchLocalCopyRegistry.Unregister
 
     Private _modeSaving As Boolean
 

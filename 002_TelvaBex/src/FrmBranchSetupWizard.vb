@@ -40,7 +40,7 @@ Partial Public Class FrmBranchSetupWizard
     End Function
 
     Private Shared Function ConnectionString() As String
-        Return SilaFinancialStatementsSchemaService.ResolveConnectionString("")
+        Return VelratoFinancialStatementsSchemaService.ResolveConnectionString("")
     End Function
 
     Private Sub FrmBranchSetupWizard_Load(ByVal sender As Object, ByVal e As EventArgs) _
@@ -562,7 +562,7 @@ Partial Public Class FrmBranchSetupWizard
         Handles MyBase.KeyDown
         ' Esc closes only without modifier keys and only when SilaEscClose.ShouldClose agrees.
         If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso
-           SilaEscClose.ShouldClose(Me) Then
+           VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             CloseFromEsc()
         End If

@@ -13,7 +13,7 @@ Public Class FrmCashFlowDetails
 
         ' Falls back to the service's table when Details was never set.
         GridControlDetails.DataSource = If(Details, VelratoCashFlowService.CreateDetailsTable())
-        VelratoReportDimensions.ApplyDimensionColumns(GridViewDetails, New GridColumn() {colTreeCostName}, Nothing, Nothing, Nothing)
+        SilaReportDimensions.ApplyDimensionColumns(GridViewDetails, New GridColumn() {colTreeCostName}, Nothing, Nothing, Nothing)
     End Sub
 
     Private Sub OpenFocusedQaid()

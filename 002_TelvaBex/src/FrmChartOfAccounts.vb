@@ -95,7 +95,7 @@ Friend NotInheritable Class FrmChartOfAccounts
             colTreeName.AppearanceCell.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Near
             ' Amounts are shown only after load and only when the user has the right. Before load
             ' this is always False.
-            Dim canReadAmounts = _chartColumnsLive AndAlso SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts()
+            Dim canReadAmounts = _chartColumnsLive AndAlso VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts()
             For Each column As DevExpress.XtraTreeList.Columns.TreeListColumn In TreeList1.Columns
                 ' A fixed set of columns is always offered. The amounts column needs the right,
                 ' the cost-center column needs load plus the cost-center permission, and the

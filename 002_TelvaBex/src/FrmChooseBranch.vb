@@ -75,7 +75,7 @@ Public Class FrmChooseBranch
         If e.KeyCode = Keys.Enter Then
             e.Handled = True
             Choose()
-        ElseIf e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        ElseIf e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Me.DialogResult = DialogResult.Cancel
             Me.Close()

@@ -78,7 +78,7 @@ Partial Public Class FrmChoseCombany
         ' default is being saved.
         CancelResidentAutomaticSelection()
         Try
-            VelratoResidentDeviceSettings.SaveDefault(
+            SilaResidentDeviceSettings.SaveDefault(
                 My.Settings.server_name,
                 My.Settings.Company_db,
                 TryCast(GridControl1.DataSource, DataTable),

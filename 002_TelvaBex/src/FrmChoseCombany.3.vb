@@ -197,7 +197,7 @@ Partial Public Class FrmChoseCombany
                 Return
             End If
 
-            Dim updateResult = VelratoDirectUpdateInstaller.TryApply(
+            Dim updateResult = SilaDirectUpdateInstaller.TryApply(
             applicationRoot,
             updateRoot,
             Sub(message) LogDirectUpdateEvent(message))
@@ -247,7 +247,7 @@ Partial Public Class FrmChoseCombany
 
     Private Sub FrmChoseCombany_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         VelratoUpdateHealthSignal.TrySignalFromEnvironment()
-        ReleaseInformation.Text = VelratoReleaseInformation.Caption()
+        ReleaseInformation.Text = SilaReleaseInformation.Caption()
 
         UpdateCompanySelectionSupportAvailability()
         Threading.Thread.CurrentThread.CurrentUICulture = New System.Globalization.CultureInfo("ar")
@@ -317,16 +317,16 @@ Partial Public Class FrmChoseCombany
                 Return
             End If
 
-            connectionState.Defaults = VelratoStartupConnectionDefaults.Resolve(My.Settings.server_name, My.Settings.name_sa, My.Settings.pas_sa, My.Settings.Company_db, Environment.MachineName)
+            connectionState.Defaults = SilaStartupConnectionDefaults.Resolve(My.Settings.server_name, My.Settings.name_sa, My.Settings.pas_sa, My.Settings.Company_db, Environment.MachineName)
             VelratoCloudRuntime.ValidateServerAccess(connectionState.Defaults.ServerName, connectionState.Defaults.CompanyDatabase)
 
             ' Settings are written back only when defaults had to be filled in.
             If connectionState.Defaults.UsesDefaultValues Then
                 Dim settingsUpdate As New StartupSettingsUpdate
                 settingsUpdate.State = connectionState
-                settingsUpdate.ConnectionString = VelratoStartupConnectionDefaults.BuildServerConnectionString(settingsUpdate.State.Defaults)
+                settingsUpdate.ConnectionString = SilaStartupConnectionDefaults.BuildServerConnectionString(settingsUpdate.State.Defaults)
 
-                VelratoSettingsStore.UpdateSettings(AddressOf settingsUpdate.Apply)
+                SilaSettingsStore.UpdateSettings(AddressOf settingsUpdate.Apply)
             End If
 
             ServerName = connectionState.Defaults.ServerName
@@ -452,7 +452,7 @@ Partial Public Class FrmChoseCombany
             Return
         End If
 
-        loadResult = VelratoCompanyRegistryLoadCoordinator.Load(
+        loadResult = SilaCompanyRegistryLoadCoordinator.Load(
             Function() LoadCompanyRegistryTable(BuildCompanyRegistryConnectionString()),
             AddressOf ClassifyCompanyRegistryFailure,
             Nothing)
@@ -487,9 +487,9 @@ Partial Public Class FrmChoseCombany
         Else
             ' A denial never falls back to the profiles provisioned on this machine. Other
             ' failures use them when they exist.
-            If loadResult.Failure Is Nothing OrElse Not VelratoBranchFallback.IsDenial(loadResult.Failure) Then
-                If VelratoBranchFallback.CompanyTableFromProfiles(CreateEmptyCompanyTable()) IsNot Nothing Then
-                    GridControl1.DataSource = VelratoBranchFallback.CompanyTableFromProfiles(CreateEmptyCompanyTable())
+            If loadResult.Failure Is Nothing OrElse Not SilaBranchFallback.IsDenial(loadResult.Failure) Then
+                If SilaBranchFallback.CompanyTableFromProfiles(CreateEmptyCompanyTable()) IsNot Nothing Then
+                    GridControl1.DataSource = SilaBranchFallback.CompanyTableFromProfiles(CreateEmptyCompanyTable())
                     GridControl1.Select()
                     ResidentStartupStatus.Text = "تعذر تحميل قائمة الشركات؛ تظهر الشركات المجهزة على هذا الجهاز."
                     SetSystemInfo()
@@ -585,13 +585,13 @@ Partial Public Class FrmChoseCombany
     End Function
 
     Private Function IsCompanyRegistryConfirmedAbsent() As Boolean
-        Return VelratoCompanyRegistryProvisioning.IsRegistryDatabaseConfirmedAbsent(
+        Return SilaCompanyRegistryProvisioning.IsRegistryDatabaseConfirmedAbsent(
             BuildCompanyRegistryMasterConnectionString(),
             My.Settings.Company_db)
     End Function
 
     Private Function IsCompanyRegistryConfirmedPresent() As Boolean
-        Return VelratoCompanyRegistryProvisioning.IsRegistryDatabaseConfirmedPresent(
+        Return SilaCompanyRegistryProvisioning.IsRegistryDatabaseConfirmedPresent(
             BuildCompanyRegistryMasterConnectionString(),
             My.Settings.Company_db)
     End Function
@@ -632,7 +632,7 @@ Partial Public Class FrmChoseCombany
                 If sqlException.Number = 208 AndAlso Me.IsCompanyRegistryConfirmedPresent() Then
                     Return SilaCompanyRegistryLoadFailureKind.RegistryTableMissing
                 End If
-                Return VelratoCompanyRegistryLoadCoordinator.ClassifySqlFailure(sqlException.Number, sqlException.Message)
+                Return SilaCompanyRegistryLoadCoordinator.ClassifySqlFailure(sqlException.Number, sqlException.Message)
             End If
 
             current = current.InnerException

@@ -18,7 +18,7 @@ Partial Public Class FrmChoseCombany
     ''' local session opened.
     ''' </summary>
     Private Async Function TryBranchFallbackAtOpenAsync(database As String, caption As String, automatic As Boolean) As Task(Of BranchOpenOutcome)
-        Dim direct = Await SilaBranchSync.DirectOpenAsync(database)
+        Dim direct = Await VelratoBranchSync.DirectOpenAsync(database)
         Dim profile As SilaBranchLocalProfile = Nothing
         If direct IsNot Nothing Then
             profile = direct.Profile
@@ -72,7 +72,7 @@ Partial Public Class FrmChoseCombany
 
     Private Async Function OpenLocalCopyAsync(profile As SilaBranchLocalProfile, caption As String, automatic As Boolean) As Task(Of Boolean)
         Dim workingConnectionString = profile.ConnectionString(30)
-        Return Await SilaStartupCoordinator.StartCompanySession(Me,
+        Return Await VelratoStartupCoordinator.StartCompanySession(Me,
             Sub()
                 TelvaBex.ConnectionString = workingConnectionString
                 TelvaBex.CompanyDatabase = profile.CompanyDatabase
@@ -91,7 +91,7 @@ Partial Public Class FrmChoseCombany
             OpenCloudCompany()
             Exit Sub
         End If
-        If SilaStartupCoordinator.IsCoordinatedStartup Then Exit Sub
+        If VelratoStartupCoordinator.IsCoordinatedStartup Then Exit Sub
         ' Ignores group rows and the case where no row is focused.
         If Not GridView1.IsDataRow(GridView1.FocusedRowHandle) Then Exit Sub
         CancelResidentAutomaticSelection()
@@ -102,16 +102,16 @@ Partial Public Class FrmChoseCombany
         If SilaCloudRuntime.IsOnline Then Return False
         Try
             If String.IsNullOrWhiteSpace(selectedDatabaseName) Then Return False
-            Dim connectionProfile = New SilaStartupConnectionProfile(SilaConnectionSettings.server_name, SilaConnectionSettings.name_sa, SilaConnectionSettings.pas_sa, SilaConnectionSettings.Company_db, False)
+            Dim connectionProfile = New SilaStartupConnectionProfile(VelratoConnectionSettings.server_name, VelratoConnectionSettings.name_sa, VelratoConnectionSettings.pas_sa, VelratoConnectionSettings.Company_db, False)
             Dim companyConnectionString = SilaStartupConnectionDefaults.BuildCompanyConnectionString(connectionProfile, selectedDatabaseName, Convert.ToString(TelvaBexModule.AccessPort))
             companyConnectionString = SilaCompanyLinkState.SessionConnectionString(companyConnectionString, selectedDatabaseName)
             Dim directRegistryConnection = SilaStartupConnectionDefaults.BuildCompanyConnectionString(connectionProfile, connectionProfile.CompanyDatabase, Convert.ToString(TelvaBexModule.AccessPort))
             ' Branch profiles are tried first. Only NotHandled falls through to the server open.
-            If SilaBranchProfileStore.HasAny() Then
+            If VelratoBranchProfileStore.HasAny() Then
                 Dim outcome = Await TryBranchFallbackAtOpenAsync(selectedDatabaseName, selectedCompanyName, automatic)
                 If outcome <> BranchOpenOutcome.NotHandled Then Return outcome = BranchOpenOutcome.Started
             End If
-            Return Await SilaStartupCoordinator.StartCompanySession(Me,
+            Return Await VelratoStartupCoordinator.StartCompanySession(Me,
                 Sub()
                     DatabaseName = selectedDatabaseName
                     ConnectionString = companyConnectionString

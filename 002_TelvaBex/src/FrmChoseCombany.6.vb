@@ -25,7 +25,7 @@ Partial Public Class FrmChoseCombany
                 ResidentStartupStatus.Text = "تعذر تحميل الشركات؛ إعادة محاولة محدودة تلقائيًا."
                 Return
             End If
-            Dim savedDatabase = VelratoResidentDeviceSettings.ReadDefault(
+            Dim savedDatabase = SilaResidentDeviceSettings.ReadDefault(
                 My.Settings.server_name, My.Settings.Company_db)
             selectedDatabase = SilaResidentStartupPolicy.ResolveDefault(table, savedDatabase)
             ' An empty result means there is no single confirmed default. Automatic selection is
@@ -39,7 +39,7 @@ Partial Public Class FrmChoseCombany
             ' The resolved database is saved only when nothing was saved before. A later failed
             ' open therefore leaves an existing default unchanged.
             If savedDatabase.Length = 0 Then
-                VelratoResidentDeviceSettings.SaveDefault(
+                SilaResidentDeviceSettings.SaveDefault(
                     My.Settings.server_name, My.Settings.Company_db, table, selectedDatabase)
             End If
             ' Single throws if no row, or more than one row, matches ignoring case. The Catch
@@ -109,8 +109,8 @@ Partial Public Class FrmChoseCombany
             If Not IsDisposed AndAlso Not _selectorClosing AndAlso VelratoCloudRuntime.IsOnline Then
                 ' A denial gets no fallback list. It shows an empty table and the error details
                 ' instead.
-                Dim fallbackTable As DataTable = If(VelratoBranchFallback.IsDenial(ex), Nothing,
-                    VelratoBranchFallback.CompanyTableFromProfiles(CreateEmptyCompanyTable()))
+                Dim fallbackTable As DataTable = If(SilaBranchFallback.IsDenial(ex), Nothing,
+                    SilaBranchFallback.CompanyTableFromProfiles(CreateEmptyCompanyTable()))
                 If fallbackTable IsNot Nothing Then
                     GridControl1.DataSource = fallbackTable
                     ResidentStartupStatus.Text = "تعذر تحميل قائمة الشركات؛ تظهر الشركات المجهزة على هذا الجهاز."

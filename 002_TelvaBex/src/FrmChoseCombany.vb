@@ -400,7 +400,7 @@ Partial Public Class FrmChoseCombany
 
             Dim dataTable As DataTable = TryCast(GridControl1.DataSource, DataTable)
             _markerDefaultKey = SilaResidentStartupPolicy.ResolveDefault(dataTable,
-                VelratoResidentDeviceSettings.ReadDefault(My.Settings.server_name, My.Settings.Company_db))
+                SilaResidentDeviceSettings.ReadDefault(My.Settings.server_name, My.Settings.Company_db))
 
         Catch
 

@@ -63,7 +63,7 @@ Public Class FrmCloudAccounts
         End If
 
         Try
-            VelratoCloudPolicy.NormalizeEnrollmentCode(text)
+            SilaCloudPolicy.NormalizeEnrollmentCode(text)
             Return False
         Catch ex As ArgumentException
             Return True

@@ -18,7 +18,7 @@ Partial Public Class FrmCloudAdministration
     Friend Sub UseAdministrationPassword(password As String)
         ' An invalid password throws before it is stored, so _password never holds a rejected
         ' value.
-        If Not VelratoCloudPolicy.IsConnectionAdministrator(password) Then Throw New UnauthorizedAccessException("كلمة المرور غير صحيحة.")
+        If Not SilaCloudPolicy.IsConnectionAdministrator(password) Then Throw New UnauthorizedAccessException("كلمة المرور غير صحيحة.")
         _password = password
     End Sub
 
@@ -39,7 +39,7 @@ Partial Public Class FrmCloudAdministration
         commandsLayout.Enabled = Not _busy AndAlso _snapshot IsNot Nothing AndAlso VelratoCloudRuntime.PendingAdministration() Is Nothing
         continueButton.Enabled = Not _busy
         continueButton.Text = If(VelratoCloudRuntime.PendingAdministration() Is Nothing, "تحديث البيانات", "متابعة العملية")
-        unlinkButton.Enabled = Not _busy AndAlso VelratoCloudRuntime.IsBound AndAlso VelratoCloudPolicy.IsConnectionAdministrator(_password)
+        unlinkButton.Enabled = Not _busy AndAlso VelratoCloudRuntime.IsBound AndAlso SilaCloudPolicy.IsConnectionAdministrator(_password)
     End Sub
 
     Private Sub UnlinkClicked(sender As Object, e As EventArgs) Handles unlinkButton.Click
@@ -99,7 +99,7 @@ Partial Public Class FrmCloudAdministration
         Dim notFound = False
         Try
             status = Await VelratoCloudRuntime.AdministrationStatusAsync(pending.RequestId, _cancel.Token)
-        Catch ex As VelratoCloudRequestException When ex.StatusCode = 404
+        Catch ex As SilaCloudRequestException When ex.StatusCode = 404
             notFound = True
         End Try
         ' A 404 means the server has no record of this request ID, so the pending request is
@@ -203,7 +203,7 @@ Partial Public Class FrmCloudAdministration
     End Sub
 
     Private Async Sub AdministrationShown(sender As Object, e As EventArgs) Handles Me.Shown
-        If Not VelratoCloudPolicy.IsConnectionAdministrator(_password) Then
+        If Not SilaCloudPolicy.IsConnectionAdministrator(_password) Then
             Using input = New TextEdit()
                 input.Properties.UseSystemPasswordChar = True
                 _password = Convert.ToString(DevExpress.XtraEditors.XtraInputBox.Show(New XtraInputBoxArgs() With {.Caption = "التحقق", .Prompt = "كلمة المرور", .Editor = input}))

@@ -588,7 +588,7 @@ Partial Class FrmCloudTrial
         ClientSize = New Size(820, 420)
         Text = "مرحبًا بك في سيلا ERP"
         Controls.Add(rootLayout)
-        VelratoEntryDialogLayout.Configure(Me)
+        SilaEntryDialogLayout.Configure(Me)
         IconOptions.Image = My.Resources.OS_png
         ResumeLayout(False)
     End Sub

@@ -45,7 +45,7 @@ Public Class FrmCloudTrial
                 For Each height In {80, 44, 44, -1, 44}
                     root.RowStyles.Add(New RowStyle(If(height < 0, SizeType.Percent, SizeType.Absolute), If(height < 0, 100, height)))
                 Next
-                root.Controls.Add(VelratoEntryDialogLayout.Header("بيانات دخول شركتك", "اسم الدخول: " & customer, Nothing, Nothing), 0, 0)
+                root.Controls.Add(SilaEntryDialogLayout.Header("بيانات دخول شركتك", "اسم الدخول: " & customer, Nothing, Nothing), 0, 0)
                 root.Controls.Add(New LabelControl() With {.Text = "كلمة المرور", .Dock = DockStyle.Fill, .AutoSizeMode = LabelAutoSizeMode.Vertical}, 0, 1)
                 password.Properties.UseSystemPasswordChar = True
                 password.Properties.MaxLength = 128
@@ -81,8 +81,8 @@ Public Class FrmCloudTrial
                 form.Controls.Add(root)
                 form.AcceptButton = confirm
                 form.CancelButton = cancel
-                VelratoEntryDialogLayout.Configure(form)
-                VelratoEntryDialogLayout.Primary(confirm)
+                SilaEntryDialogLayout.Configure(form)
+                SilaEntryDialogLayout.Primary(confirm)
                 AddHandler form.Shown, Sub(sender, e)
                                            password.Select()
                                        End Sub
@@ -297,7 +297,7 @@ Public Class FrmCloudTrial
                 For Each height In {80, 44, -1, 44}
                     root.RowStyles.Add(New RowStyle(If(height < 0, SizeType.Percent, SizeType.Absolute), If(height < 0, 100, height)))
                 Next
-                root.Controls.Add(VelratoEntryDialogLayout.Header("سبق استخدام التجربة على هذا الجهاز",
+                root.Controls.Add(SilaEntryDialogLayout.Header("سبق استخدام التجربة على هذا الجهاز",
                                                                "أدخل كلمة مرور الدعم لفتح تجربة جديدة وإزالة الأثر السابق من الخادم", Nothing, Nothing), 0, 0)
                 password.Properties.UseSystemPasswordChar = True
                 password.Properties.MaxLength = 128
@@ -324,8 +324,8 @@ Public Class FrmCloudTrial
                 form.Controls.Add(root)
                 form.AcceptButton = confirm
                 form.CancelButton = cancel
-                VelratoEntryDialogLayout.Configure(form)
-                VelratoEntryDialogLayout.Primary(confirm)
+                SilaEntryDialogLayout.Configure(form)
+                SilaEntryDialogLayout.Primary(confirm)
                 AddHandler form.Shown, Sub()
                                            password.Select()
                                        End Sub
@@ -573,10 +573,10 @@ Public Class FrmCloudTrial
             unknownRequest = True
             ' Only a server code other than SERVICE_UNAVAILABLE shows as an error; network faults
             ' and unavailability show as warnings.
-            Dim serverRejected = TypeOf ex Is VelratoCloudRequestException AndAlso
-                DirectCast(ex, VelratoCloudRequestException).ServerCode <> "SERVICE_UNAVAILABLE"
-            If TypeOf ex Is VelratoCloudRequestException AndAlso
-               DirectCast(ex, VelratoCloudRequestException).ServerCode = "TRIAL_PHONE_RATE_LIMIT" Then retrySeconds = 15 * 60
+            Dim serverRejected = TypeOf ex Is SilaCloudRequestException AndAlso
+                DirectCast(ex, SilaCloudRequestException).ServerCode <> "SERVICE_UNAVAILABLE"
+            If TypeOf ex Is SilaCloudRequestException AndAlso
+               DirectCast(ex, SilaCloudRequestException).ServerCode = "TRIAL_PHONE_RATE_LIMIT" Then retrySeconds = 15 * 60
             SetStatus(status, ex.Message & " يمكنك متابعة الطلب نفسه دون إرسال مكرر.", If(serverRejected, 2, 1))
         Finally
             If Not IsDisposed Then SetBusy(False)
@@ -669,7 +669,7 @@ Public Class FrmCloudTrial
             If Not IsDisposed Then DialogResult = DialogResult.OK
         Catch ex As OperationCanceledException
             Return
-        Catch ex As VelratoCloudRequestException When ex.ServerCode = "TRIAL_ALREADY_CLAIMED"
+        Catch ex As SilaCloudRequestException When ex.ServerCode = "TRIAL_ALREADY_CLAIMED"
             ' The next Finish click asks for the support password and releases the earlier claim
             ' before retrying.
             claimBlocked = True
@@ -677,16 +677,16 @@ Public Class FrmCloudTrial
                       "سبق استخدام التجربة المجانية على هذا الجهاز. اضغط «متابعة التجهيز» وأدخل كلمة مرور " &
                       "الدعم لفتح تجربة جديدة وإزالة الأثر السابق، أو «تفعيل النسخة» لربط الشركة التي جهزها" &
                       " الدعم، دون إعادة تثبيت البرنامج.", 1)
-        Catch ex As VelratoCloudRequestException When ex.ServerCode = "TRIAL_PURGED"
+        Catch ex As SilaCloudRequestException When ex.ServerCode = "TRIAL_PURGED"
             SetStatus(progressStatus,
                       "حُذفت الشركة التجريبية السابقة. يستطيع الدعم تجهيز شركة فارغة؛ اضغط «تفعيل النسخة» " &
                       "لربطها ثم تفعيل اشتراكك.", 1)
-        Catch ex As VelratoCloudRequestException When ex.ServerCode = "INITIAL_PASSWORD_REQUIRED" OrElse
+        Catch ex As SilaCloudRequestException When ex.ServerCode = "INITIAL_PASSWORD_REQUIRED" OrElse
                                                    ex.ServerCode = "INITIAL_PASSWORD_INVALID"
             If IsDisposed OrElse Disposing Then Return
             wizard.SelectedPage = LoginPage
             SetStatus(loginStatus, "أدخل كلمة المرور لاستكمال طلب شركتك المحفوظ.", 2)
-        Catch ex As VelratoCloudRequestException When ex.ServerCode = "TRIAL_PHONE_VERIFICATION_REQUIRED"
+        Catch ex As SilaCloudRequestException When ex.ServerCode = "TRIAL_PHONE_VERIFICATION_REQUIRED"
             If IsDisposed OrElse Disposing Then Return
             ' A new phone context and a cleared attempt let the user request a fresh code; sending
             ' is left to the user.

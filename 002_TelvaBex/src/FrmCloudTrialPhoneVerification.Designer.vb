@@ -51,7 +51,7 @@ Partial Class FrmCloudTrialPhoneVerification
                                                                            System.Windows.Forms.SizeType.Absolute),
                                                                        If(height < 0, 100.0!, CSng(height))))
         Next
-        header = VelratoEntryDialogLayout.Header("تأكيد رقم الواتساب",
+        header = SilaEntryDialogLayout.Header("تأكيد رقم الواتساب",
                                               "رمز من 6 أرقام صالح لمدة 5 دقائق. لا تشاركه مع أحد.",
                                               Nothing,
                                               Nothing)
@@ -208,8 +208,8 @@ Partial Class FrmCloudTrialPhoneVerification
         Me.AcceptButton = Me.VerifyButton
         Me.CancelButton = preparedCancel
         Me.Controls.Add(layout)
-        VelratoEntryDialogLayout.Configure(Me)
-        VelratoEntryDialogLayout.Primary(Me.VerifyButton)
+        SilaEntryDialogLayout.Configure(Me)
+        SilaEntryDialogLayout.Primary(Me.VerifyButton)
 
     End Sub
 

@@ -288,7 +288,7 @@ Public Class FrmCompany
         ElseIf e.KeyCode = Keys.F2 Then
             BtnPrint_Click(Nothing, Nothing)
         ElseIf e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None Then
-            If SilaEscClose.ShouldClose(Me) Then
+            If VelratoEscClose.ShouldClose(Me) Then
                 e.Handled = True
                 Me.Close()
             End If

@@ -88,8 +88,8 @@ Public Class FrmCompanyCard
 
     Private Sub com_tamen_name_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles com_tamen_name.ButtonClick
         ' The press is marked so the Click handler skips the search for this same press.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             com_tamen_name_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -117,7 +117,7 @@ Public Class FrmCompanyCard
     End Sub
 
     Private Sub com_tamen_name_Click(sender As Object, e As EventArgs) Handles com_tamen_name.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If com_tamen_name.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             com_tamen_name_ButtonClick(Nothing, Nothing)
         End If
@@ -131,8 +131,8 @@ Public Class FrmCompanyCard
     End Sub
 
     Private Sub com_name_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles ComName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             com_name_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -162,7 +162,7 @@ Public Class FrmCompanyCard
     End Sub
 
     Private Sub com_name_Click(sender As Object, e As EventArgs) Handles ComName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If ComName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             com_name_ButtonClick(Nothing, Nothing)
         End If
@@ -174,8 +174,8 @@ Public Class FrmCompanyCard
     End Sub
 
     Private Sub price_exam_name_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles PriceExamName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             price_exam_name_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -202,7 +202,7 @@ Public Class FrmCompanyCard
     End Sub
 
     Private Sub price_exam_name_Click(sender As Object, e As EventArgs) Handles PriceExamName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If PriceExamName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             price_exam_name_ButtonClick(Nothing, Nothing)
         End If
@@ -259,7 +259,7 @@ Public Class FrmCompanyCard
             BtnSave_Click(Nothing, Nothing)
         ElseIf e.KeyCode = Keys.F1 Then
             BtnNew_Click(Nothing, Nothing)
-        ElseIf e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        ElseIf e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Me.Close()
         End If

@@ -61,8 +61,8 @@ Public Class FrmCrmAssign
         ConfigureLookup(RepEdit)
         ConfigureLookup(TypeEdit)
         ConfigureLookup(PriorityEdit)
-        RepEdit.Properties.DataSource = VelratoCrmDesktop.ReferenceData(service, "OwnerUser", 0)
-        TypeEdit.Properties.DataSource = VelratoCrmDesktop.ReferenceData(service, "ActivityTypeId", 0)
+        RepEdit.Properties.DataSource = SilaCrmDesktop.ReferenceData(service, "OwnerUser", 0)
+        TypeEdit.Properties.DataSource = SilaCrmDesktop.ReferenceData(service, "ActivityTypeId", 0)
         PriorityEdit.Properties.DataSource = FrmCrmEditor.OptionsFor("Priority", "Activity")
         PriorityEdit.EditValue = "Normal"
 
@@ -108,7 +108,7 @@ Public Class FrmCrmAssign
         SafeRun(Sub()
                     Using picker As New FrmCrmPickParty()
                         If picker.ShowDialog(Me) <> DialogResult.OK OrElse picker.SelectedPartyId <= 0 Then Return
-                        Dim partyId As Long = VelratoCrmCustomerFileData.EnsureCrmParty(service, picker.SelectedPartyId)
+                        Dim partyId As Long = SilaCrmCustomerFileData.EnsureCrmParty(service, picker.SelectedPartyId)
                         ' Duplicates are checked against the id that EnsureCrmParty returns, not
                         ' the one the picker returned.
                         If Not parties.AsEnumerable().Any(Function(r) CLng(r("ID")) = partyId) Then

@@ -28,15 +28,15 @@ Public Class FrmCrmCollectionReminder
 
         ' إرسال الواتساب: صلاحية الإرسال + ترخيص الخدمة + الصلاحية الجارية، وله حساب مستهدف.
         Dim access As SilaCrmAccess = Me.service.GetAccess()
-        Dim currentUserNumber As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim currentUserNumber As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         Me.whatsappAllowed = access.CanSend AndAlso GlobalVariables.FormAccess("الواتساب", False) AndAlso
-                             SilaWhatsAppAccessPolicy.HasCurrentBarPermission(currentUserNumber)
+                             VelratoWhatsAppAccessPolicy.HasCurrentBarPermission(currentUserNumber)
         ' Enabled mirrors Visible, so the box can never be ticked while hidden.
         Me.SendCheck.Visible = Me.whatsappAllowed AndAlso Me.accountId > 0
         Me.SendCheck.Enabled = Me.SendCheck.Visible
 
         Me.StatusLabel.Text = "حدد الموعد المتفق عليه ثم اضغط «حفظ»."
-        SilaCrmUi.Attach(Me, Nothing)
+        VelratoCrmUi.Attach(Me, Nothing)
     End Sub
 
     Private Sub BtnSave_Click(sender As Object, e As EventArgs) Handles BtnSave.Click
@@ -88,8 +88,8 @@ Public Class FrmCrmCollectionReminder
         If Not GlobalVariables.FormAccess("الواتساب", False) Then
             Throw New InvalidOperationException("ترخيصك لا يدعم خدمة واتساب")
         End If
-        Dim currentUserNumber As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
-        If Not SilaWhatsAppAccessPolicy.HasCurrentBarPermission(currentUserNumber) Then
+        Dim currentUserNumber As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
+        If Not VelratoWhatsAppAccessPolicy.HasCurrentBarPermission(currentUserNumber) Then
             Throw New UnauthorizedAccessException("ليس لديك صلاحية استخدام واتساب")
         End If
         ' The saved message template is keyed by the program settings IDNumber, so it must parse
@@ -103,7 +103,7 @@ Public Class FrmCrmCollectionReminder
            programSettingsNumber <= 0D Then
             Throw New InvalidOperationException("تعذر تحديد إعدادات البرنامج الحالية. أعد فتح النظام ثم حاول مجددًا.")
         End If
-        Dim whatsappRuntimeResult As SilaWhatsAppRuntimeCreateResult = SilaWhatsAppRuntimeComposition.TryCreate(Nothing, Nothing)
+        Dim whatsappRuntimeResult As SilaWhatsAppRuntimeCreateResult = VelratoWhatsAppRuntimeComposition.TryCreate(Nothing, Nothing)
         If Not whatsappRuntimeResult.Succeeded Then
             Throw New InvalidOperationException(whatsappRuntimeResult.UserMessageArabic)
         End If
@@ -154,7 +154,7 @@ Public Class FrmCrmCollectionReminder
                     .Message = debtRowModel.SMS_CustomMessage
                 }
             }
-            Dim prepared As SilaWhatsAppDebtPreparation = SilaWhatsAppDebtClaimService.Prepare(SilaWhatsAppDebtClaimService.CreatePreview(previewItems))
+            Dim prepared As VelratoWhatsAppDebtPreparation = VelratoWhatsAppDebtClaimService.Prepare(VelratoWhatsAppDebtClaimService.CreatePreview(previewItems))
             ' Prepare may drop the item, in which case nothing is queued and no error is raised.
             If prepared.Eligible.Count = 0 Then
                 Return "لا مطالبة واتساب مؤهلة (رقم غير صالح أو بلا موافقة تواصل موثقة)."
@@ -172,7 +172,7 @@ Public Class FrmCrmCollectionReminder
 
             If queuedCount > 0 Then
                 ' The worker host is started only when at least one message was queued.
-                SilaWhatsAppApplicationWorkerHost.EnsureStarted()
+                VelratoWhatsAppApplicationWorkerHost.EnsureStarted()
             End If
         End Using
 

@@ -88,8 +88,8 @@ Public Class FrmCrmCompose
             ' With no contact chosen EditValue is Nothing and this yields 0.
             Dim contactId = Convert.ToInt64(ContactsEdit.EditValue)
             Dim contact = service.Read("Contact", contactId)
-            If VelratoCrmRules.HasUnresolvedTokens(MessageEdit.Text) Then Throw New ArgumentException("أكمل الخانات بين الأقواس قبل الإرسال")
-            Dim att = If(selectedPath = "", Nothing, VelratoCrmDesktop.MakeAttachment(selectedPath))
+            If SilaCrmRules.HasUnresolvedTokens(MessageEdit.Text) Then Throw New ArgumentException("أكمل الخانات بين الأقواس قبل الإرسال")
+            Dim att = If(selectedPath = "", Nothing, SilaCrmDesktop.MakeAttachment(selectedPath))
 
             Dim review = ContactsEdit.Text & Environment.NewLine & Convert.ToString(contact("WhatsApp")) & Environment.NewLine & Environment.NewLine & MessageEdit.Text & Environment.NewLine & "المرفق: " & AttachmentValue.Text
             ' Declining the review returns with nothing locked or queued.

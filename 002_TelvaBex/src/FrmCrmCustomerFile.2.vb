@@ -296,7 +296,7 @@ Partial Public Class FrmCrmCustomerFile
                     ' Without a CRM party id there is nothing to assign.
                     If crmPartyId <= 0 Then Exit Sub
                     Using assign As New FrmCrmAssign(service, New Long() {crmPartyId}, 0, 0, "")
-                        SilaFormPlacement.CenterOnOwner(assign, Me, False)
+                        VelratoFormPlacement.CenterOnOwner(assign, Me, False)
                         assign.ShowDialog(Me)
                     End Using
                     ReloadCore()
@@ -319,7 +319,7 @@ Partial Public Class FrmCrmCustomerFile
                     ' locationReady is set in ApplyFile only when the HasLocation column exists.
                     If crmPartyId <= 0 OrElse Not locationReady Then Exit Sub
                     Using location As New FrmCrmPartyLocation(service, crmPartyId, ValueName.Text)
-                        SilaFormPlacement.CenterOnOwner(location, Me, False)
+                        VelratoFormPlacement.CenterOnOwner(location, Me, False)
                         If location.ShowDialog(Me) = DialogResult.OK Then
                             ReloadCore()
                             StatusLabel.Text = "حُفظ موقع العميل؛ سيقاس عليه إثبات الزيارة في خط السير."
@@ -453,12 +453,12 @@ Partial Public Class FrmCrmCustomerFile
         ' The circle is two pixels smaller than the control, and integer division centers it.
         Dim size = Math.Min(Avatar.Width, Avatar.Height) - 2
         Dim bounds = New Rectangle((Avatar.Width - size) \ 2, (Avatar.Height - size) \ 2, size, size)
-        Dim tone = SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor, SilaWorkspaceThemeHelper.PrimaryColor, 0.85F)
+        Dim tone = VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, VelratoWorkspaceThemeHelper.PrimaryColor, 0.85F)
         Using brush As New SolidBrush(tone)
             g.FillEllipse(brush, bounds)
         End Using
         Using font As New Font("Segoe UI Semibold", 18.0F)
-            TextRenderer.DrawText(g, initials, font, bounds, SilaWorkspaceThemeHelper.GetTextColor(tone),
+            TextRenderer.DrawText(g, initials, font, bounds, VelratoWorkspaceThemeHelper.GetTextColor(tone),
                                   TextFormatFlags.HorizontalCenter Or TextFormatFlags.RightToLeft Or
                                   TextFormatFlags.VerticalCenter Or TextFormatFlags.NoPadding)
         End Using

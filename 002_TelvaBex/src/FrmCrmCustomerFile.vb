@@ -96,12 +96,12 @@ Partial Public Class FrmCrmCustomerFile
 
     Public Shared Sub OpenForParty(owner As Form, partyId As Long)
         ' Returns without any message when the CRM desktop is not available.
-        If Not VelratoCrmDesktop.Available() Then Exit Sub
-        Dim s = VelratoCrmDesktop.CreateService()
+        If Not SilaCrmDesktop.Available() Then Exit Sub
+        Dim s = SilaCrmDesktop.CreateService()
         s.EnsureReadyForUse()
         ' The CRM party is ensured before the window is built. The form therefore always opens
         ' with a linked id, even for a card that had none.
-        Dim crmId = VelratoCrmCustomerFileData.EnsureCrmParty(s, partyId)
+        Dim crmId = SilaCrmCustomerFileData.EnsureCrmParty(s, partyId)
         ' The With initializer runs after New returns. Anything in the constructor that reads
         ' crmPartyId still sees 0.
         Dim f As New FrmCrmCustomerFile(s, partyId) With {.crmPartyId = crmId}
@@ -140,7 +140,7 @@ Partial Public Class FrmCrmCustomerFile
     End Sub
 
     Private Sub FetchFile()
-        Dim ds = VelratoCrmCustomerFileData.Load(service, cardPartyId)
+        Dim ds = SilaCrmCustomerFileData.Load(service, cardPartyId)
 
         ' Relinks only when the header row exists and its CrmPartyId is still null. With an empty
         ' Header table this is skipped, and HeaderCrmPartyId below throws.
@@ -148,8 +148,8 @@ Partial Public Class FrmCrmCustomerFile
             ' The id this call returns is not used here. The reload on the next line brings the
             ' new id back in the header, which keeps the header and crmPartyId consistent. This
             ' costs a second load only when the link was missing.
-            VelratoCrmCustomerFileData.EnsureCrmParty(service, cardPartyId)
-            ds = VelratoCrmCustomerFileData.Load(service, cardPartyId)
+            SilaCrmCustomerFileData.EnsureCrmParty(service, cardPartyId)
+            ds = SilaCrmCustomerFileData.Load(service, cardPartyId)
         End If
 
         ' fileData must be assigned before HeaderCrmPartyId runs, because that function reads the

@@ -248,7 +248,7 @@ Partial Public Class FrmCrmDeals
 
     Private Sub NewQuotation()
         If selectedRow IsNot Nothing Then
-            VelratoCrmDesktop.NewQuotation(Me, service, CLng(selectedRow("ID")))
+            SilaCrmDesktop.NewQuotation(Me, service, CLng(selectedRow("ID")))
             StatusLabel.Text = "فُتح عرض سعر للفرصة المحددة؛ يُربط المستند بالفرصة عند حفظه."
         End If
     End Sub

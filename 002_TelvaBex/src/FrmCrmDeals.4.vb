@@ -48,9 +48,9 @@ Partial Public Class FrmCrmDeals
             ' The calls run one after another off the UI thread. Any exception skips all the
             ' assignments below, so the screen is never partly updated.
             Await Task.Run(Sub()
-                               owners = VelratoCrmDesktop.ReferenceData(service, "OwnerUser", 0L)
-                               sources = VelratoCrmDesktop.ReferenceData(service, "SourceId", 0L)
-                               tags = VelratoCrmDesktop.ReferenceData(service, "TagId", 0L)
+                               owners = SilaCrmDesktop.ReferenceData(service, "OwnerUser", 0L)
+                               sources = SilaCrmDesktop.ReferenceData(service, "SourceId", 0L)
+                               tags = SilaCrmDesktop.ReferenceData(service, "TagId", 0L)
                                prefs = service.Preferences("Board")
                                flts = service.Preferences("Filter")
                                data = service.Dashboard(fromUtc, toExclusiveUtc, search, -1L, 0L, False, 0L)

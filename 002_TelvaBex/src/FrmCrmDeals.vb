@@ -107,9 +107,9 @@ Partial Public Class FrmCrmDeals
     End Sub
 
     Private Sub LoadFilters()
-        OwnerFilter.Properties.DataSource = VelratoCrmDesktop.ReferenceData(service, "OwnerUser", 0L)
-        SourceFilter.Properties.DataSource = VelratoCrmDesktop.ReferenceData(service, "SourceId", 0L)
-        TagFilter.Properties.DataSource = VelratoCrmDesktop.ReferenceData(service, "TagId", 0L)
+        OwnerFilter.Properties.DataSource = SilaCrmDesktop.ReferenceData(service, "OwnerUser", 0L)
+        SourceFilter.Properties.DataSource = SilaCrmDesktop.ReferenceData(service, "SourceId", 0L)
+        TagFilter.Properties.DataSource = SilaCrmDesktop.ReferenceData(service, "TagId", 0L)
     End Sub
 
     ''' <summary>يحسب عدد الفلاتر النشطة ليعرضه على زر «الفلاتر».</summary>

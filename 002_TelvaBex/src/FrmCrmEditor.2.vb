@@ -102,7 +102,7 @@ Partial Public Class FrmCrmEditor
             Dim editor As New TextEdit With {.EditValue = "مستخدم", .Enabled = False}
             ' Without permission for the user list, the generic placeholder text stays.
             Try
-                Dim assignerRow = VelratoCrmDesktop.ReferenceData(service, "OwnerUser", PartyId()).AsEnumerable().FirstOrDefault(Function(item) CLng(item("ID")) = assigner)
+                Dim assignerRow = SilaCrmDesktop.ReferenceData(service, "OwnerUser", PartyId()).AsEnumerable().FirstOrDefault(Function(item) CLng(item("ID")) = assigner)
                 If assignerRow IsNot Nothing Then editor.EditValue = CStr(assignerRow("Name"))
             Catch ex As UnauthorizedAccessException
             End Try
@@ -215,7 +215,7 @@ Partial Public Class FrmCrmEditor
             ' write it.
             account.Tag = If(value Is Nothing OrElse IsDBNull(value), 0L, CLng(value))
             Try
-                account.Text = VelratoCrmDesktop.AccountCaption(CLng(account.Tag))
+                account.Text = SilaCrmDesktop.AccountCaption(CLng(account.Tag))
             Catch ex As UnauthorizedAccessException
                 account.Text = "حساب مرتبط — يتطلب صلاحية الحساب"
             End Try
@@ -229,13 +229,13 @@ Partial Public Class FrmCrmEditor
                             If picker.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
                             Dim accountId = picker.SelectedId
                             account.Tag = accountId
-                            account.Text = VelratoCrmDesktop.AccountCaption(accountId)
+                            account.Text = SilaCrmDesktop.AccountCaption(accountId)
                         End Using
                     Case ButtonPredefines.Plus
-                        Dim accountId = VelratoCrmDesktop.CreateAccount(service)
+                        Dim accountId = SilaCrmDesktop.CreateAccount(service)
                         If accountId > 0 Then
                             account.Tag = accountId
-                            account.Text = VelratoCrmDesktop.AccountCaption(accountId)
+                            account.Text = SilaCrmDesktop.AccountCaption(accountId)
                         End If
                     Case Else
                         ' The account form opens only when an account is linked.
@@ -251,7 +251,7 @@ Partial Public Class FrmCrmEditor
         ElseIf {"PartyId", "DealId", "CaseId", "StageId", "TagId", "SourceId", "ActivityTypeId", "CategoryId", "OwnerUser", "TeamId", "TreeID", "CurrencyId"}.Contains([field]) Then
             Dim referenceTable As DataTable
             Try
-                referenceTable = VelratoCrmDesktop.ReferenceData(service, [field], party)
+                referenceTable = SilaCrmDesktop.ReferenceData(service, [field], party)
             Catch ex As UnauthorizedAccessException
                 referenceTable = New DataTable()
                 referenceTable.Columns.Add("ID", GetType(Long))

@@ -134,7 +134,7 @@ Partial Public Class FrmCrmEditor
             editor.ShowDialog(Me)
         End Using
         LoadDetails()
-        SilaCrmUi.ApplyTheme(Me)
+        VelratoCrmUi.ApplyTheme(Me)
     End Sub
 
     Private Sub NewActivity()
@@ -152,7 +152,7 @@ Partial Public Class FrmCrmEditor
             editor.ShowDialog(Me)
         End Using
         LoadDetails()
-        SilaCrmUi.ApplyTheme(Me)
+        VelratoCrmUi.ApplyTheme(Me)
     End Sub
 
     Private Sub LogNote()
@@ -187,15 +187,15 @@ Partial Public Class FrmCrmEditor
             ' picker opens.
             view.Columns("DocumentType").Visible = False
             Dim pick As New DevExpress.XtraEditors.SimpleButton() With {.Text = "ربط المستند المحدد", .Dock = DockStyle.Bottom, .Height = 36}
-            SilaCrmUi.StyleButton(pick, "Document", False)
+            VelratoCrmUi.StyleButton(pick, "Document", False)
             picker.Controls.Add(grid)
             picker.Controls.Add(pick)
-            SilaCrmUi.Attach(picker, Nothing)
+            VelratoCrmUi.Attach(picker, Nothing)
             picker.ShowDialog(Me)
         End Using
         ' Details reload whenever the picker closes, whatever the choice.
         LoadDetails()
-        SilaCrmUi.ApplyTheme(Me)
+        VelratoCrmUi.ApplyTheme(Me)
     End Sub
 
     Private Sub AddAttachment()
@@ -206,7 +206,7 @@ Partial Public Class FrmCrmEditor
             service.AddArchiveFile(kind, recordId, picker.FileName)
         End Using
         LoadDetails()
-        SilaCrmUi.ApplyTheme(Me)
+        VelratoCrmUi.ApplyTheme(Me)
     End Sub
 
     Private Sub LoadDetails()
@@ -273,7 +273,7 @@ Partial Public Class FrmCrmEditor
             editor.ShowDialog(Me)
         End Using
         LoadDetails()
-        SilaCrmUi.ApplyTheme(Me)
+        VelratoCrmUi.ApplyTheme(Me)
     End Sub
 
     Private Sub ContactsListView_DoubleClick(ByVal sender As Object, ByVal e As EventArgs) Handles ContactsListView.DoubleClick

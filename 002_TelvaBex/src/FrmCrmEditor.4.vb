@@ -29,7 +29,7 @@ Partial Public Class FrmCrmEditor
                 Dim ed As New RepositoryItemLookUpEdit
                 ' Reference data is loaded once, when the grid is set up, so later changes do not
                 ' appear until this runs again.
-                ed.DataSource = VelratoCrmDesktop.ReferenceData(s, c.FieldName, 0L)
+                ed.DataSource = SilaCrmDesktop.ReferenceData(s, c.FieldName, 0L)
                 ed.ValueMember = "ID"
                 ed.DisplayMember = "Name"
                 ed.NullText = "غير محدد"

@@ -25,7 +25,7 @@ Partial Public Class FrmCrmEditor
 
             ' Throws if the editor under this name is not a LookUpEdit.
             Dim lookUp = CType(editors(fieldName), DevExpress.XtraEditors.LookUpEdit)
-            lookUp.Properties.DataSource = VelratoCrmDesktop.ReferenceData(service, fieldName, PartyId())
+            lookUp.Properties.DataSource = SilaCrmDesktop.ReferenceData(service, fieldName, PartyId())
             ' Clear the old choice, since it may belong to the previous party and be absent from
             ' the new list.
             lookUp.EditValue = Nothing

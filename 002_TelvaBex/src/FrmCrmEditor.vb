@@ -49,7 +49,7 @@ Partial Public Class FrmCrmEditor : Inherits DevExpress.XtraEditors.XtraForm
         ConfigureRail()
         ' Building the fields waits until the form is first shown.
         AddHandler Shown, Sub() BuildUi()
-        SilaCrmUi.Attach(Me, Nothing)
+        VelratoCrmUi.Attach(Me, Nothing)
     End Sub
 
     Private Function WindowTitle() As String
@@ -108,7 +108,7 @@ Partial Public Class FrmCrmEditor : Inherits DevExpress.XtraEditors.XtraForm
                 ' Details are reloaded and the theme reapplied whatever way the compose dialog was
                 ' closed.
                 LoadDetails()
-                SilaCrmUi.ApplyTheme(Me)
+                VelratoCrmUi.ApplyTheme(Me)
             End Sub)
     End Sub
 

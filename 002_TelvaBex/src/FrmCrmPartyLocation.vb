@@ -19,7 +19,7 @@ Public Class FrmCrmPartyLocation
         ' A blank name keeps the plain header with no dangling separator.
         HeaderLabel.Text = "تحديد موقع العميل" & If(String.IsNullOrWhiteSpace(partyName), "", " — " & partyName)
         StatusLabel.Text = "ألصق الإحداثيات كما في خرائط جوجل، مثال: 32.88, 13.19"
-        SilaCrmUi.Attach(Me, Nothing)
+        VelratoCrmUi.Attach(Me, Nothing)
     End Sub
 
     Private Sub BtnSave_Click(sender As Object, e As EventArgs) Handles BtnSave.Click

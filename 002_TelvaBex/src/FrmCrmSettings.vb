@@ -24,7 +24,7 @@ Partial Public Class FrmCrmSettings
         ColUsr_CanArchive.ColumnEdit = flagsCheck
         ColUsr_CanAssign.ColumnEdit = flagsCheck
         ColUsr_Enabled.ColumnEdit = flagsCheck
-        SilaCrmUi.Attach(Me, Nothing)
+        VelratoCrmUi.Attach(Me, Nothing)
         UpdateForTab()
         ' The first load waits for Shown, so any failure is reported with this form already on
         ' screen as its owner.
@@ -316,10 +316,10 @@ Partial Public Class FrmCrmSettings
                 roleEdit.SelectedIndex = Array.IndexOf(New String() {"Employee", "Leader", "Manager"}, CStr(r("RoleCode")))
             End If
             Dim save As New DevExpress.XtraEditors.SimpleButton With {.Text = "حفظ", .Dock = DockStyle.Bottom, .Height = 36}
-            SilaCrmUi.StyleButton(save, "Save", True)
+            VelratoCrmUi.StyleButton(save, "Save", True)
             form.Controls.Add(layoutTable)
             form.Controls.Add(save)
-            SilaCrmUi.Attach(form, Nothing)
+            VelratoCrmUi.Attach(form, Nothing)
             AddHandler save.Click, Sub()
                                         SafeRun(Sub()
                                                     If userEdit.EditValue Is Nothing OrElse teamEdit.EditValue Is Nothing Then Throw New ArgumentException("اختر المستخدم والفريق")

@@ -37,7 +37,7 @@ Partial Public Class FrmCrmToday
         ' Only UnauthorizedAccessException counts as a denial and hides the collections tab. Any
         ' other exception from the demand escapes the constructor.
         Try
-            VelratoCrmDesktop.DemandPermission("BarTreeHaraka")
+            SilaCrmDesktop.DemandPermission("BarTreeHaraka")
         Catch ex As UnauthorizedAccessException
             g = False
         End Try

@@ -8,7 +8,7 @@ Partial Public Class FrmCrmToday
         Async(
         Sub()
             Try
-                Dim data As DataSet = VelratoCrmCustomerFileData.TodayData(service)
+                Dim data As DataSet = SilaCrmCustomerFileData.TodayData(service)
                 OnUi(Sub() ApplyData(data))
             Catch exp As Exception
                 OnUi(
@@ -31,7 +31,7 @@ Partial Public Class FrmCrmToday
         If collectionsLoaded OrElse loading OrElse ServerHasRows("crm_settings") = 0 Then Return
         loading = True
         Async(
-            Function() VelratoCrmCustomerFileData.OpenDues(service),
+            Function() SilaCrmCustomerFileData.OpenDues(service),
             Sub(rows)
                 ' Loaded flags are set only on success, so after an error the next call tries
                 ' again.
@@ -104,7 +104,7 @@ Partial Public Class FrmCrmToday
         If teamLoaded OrElse loading Then Return
         loading = True
         Async(
-            Function() VelratoCrmCustomerFileData.SupervisorTeam(service),
+            Function() SilaCrmCustomerFileData.SupervisorTeam(service),
             Sub(rows)
                 teamLoaded = True
                 loading = False

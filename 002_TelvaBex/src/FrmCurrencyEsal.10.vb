@@ -205,7 +205,7 @@ Partial Public Class FrmCurrencyEsal
     Private Sub AcceptPendingParty(picker As FrmSearchTree, idEdit As Control, nameEdit As Control, melsavelEdit As Control, isDebitSide As Boolean)
         If picker Is Nothing OrElse picker.SelectedPartyID <= 0 OrElse picker.SelectedControlTreeID <= 0 Then Exit Sub
         idEdit.Text = ""
-        nameEdit.Text = SilaPartyLinkService.PendingDisplayName(OBJ.SQLconn.ConnectionString, picker.SelectedControlTreeID, picker.SelectedPartyName)
+        nameEdit.Text = VelratoPartyLinkService.PendingDisplayName(OBJ.SQLconn.ConnectionString, picker.SelectedControlTreeID, picker.SelectedPartyName)
 
         melsavelEdit.Text = CurrencyBranchBalanceText()
         ' AndAlso binds tighter than OrElse: (debit and type 19) or (credit and type 20).
@@ -251,12 +251,12 @@ Partial Public Class FrmCurrencyEsal
             pending = Nothing
             Return True
         End If
-        If Not SilaPartyLinkService.Active() Then
+        If Not VelratoPartyLinkService.Active() Then
             XtraMessageBox.Show("الأستاذ المساعد غير مفعّل الآن؛ اختر حسابًا من القائمة.", "رسـالة",
                                            MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return False
         End If
-        Dim accId As Long = SilaPartyLinkService.PeekPostingAccount(OBJ.SQLconn.ConnectionString, pending.PartyID, pending.ControlTreeID)
+        Dim accId As Long = VelratoPartyLinkService.PeekPostingAccount(OBJ.SQLconn.ConnectionString, pending.PartyID, pending.ControlTreeID)
         If accId > 0 Then
             pending = Nothing
             idEdit.Text = accId.ToString(CultureInfo.InvariantCulture)
@@ -283,7 +283,7 @@ Partial Public Class FrmCurrencyEsal
         pending = Nothing
         If OBJ.ToDec(idEdit.Text) <> 0 OrElse nameEdit.Text.Trim <> snap.Name Then Return True
         Try
-            Dim accId As Long = SilaPartyLinkService.ResolvePostingAccount(OBJ.SQLconn.ConnectionString, snap.PartyID, snap.ControlTreeID, "", SilaPartyLinkService.CurrentUserNumber())
+            Dim accId As Long = VelratoPartyLinkService.ResolvePostingAccount(OBJ.SQLconn.ConnectionString, snap.PartyID, snap.ControlTreeID, "", VelratoPartyLinkService.CurrentUserNumber())
             idEdit.Text = accId.ToString(CultureInfo.InvariantCulture)
             nameEdit.Text = OBJ.GetValue("SELECT TreeName FROM TblTree WHERE TreeID=" & accId, "TreeName")
             Return True

@@ -7,8 +7,8 @@ Partial Public Class FrmCurrencyEsal
         ' The delete button is routed through the Delete key path so clearing happens in one
         ' place. The mark lets TreeName_ma_Click swallow the click that follows, so the search
         ' dialog does not reopen.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeName_ma_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
@@ -29,7 +29,7 @@ Partial Public Class FrmCurrencyEsal
             TempFrmSearchTree_ma.SQLConditional = UserKhazenaSearchCondition("AllowChangeEsalKhazena", "a")
         ElseIf FormType_Number = 19 Then
             TempFrmSearchTree_ma.SubLedgerRole = VelratoSubLedgerPickRole.Party
-            TempFrmSearchTree_ma.AllowParties = SilaPartyLinkService.Active()
+            TempFrmSearchTree_ma.AllowParties = VelratoPartyLinkService.Active()
         End If
 
         TempFrmSearchTree_ma.ChildOnly = False
@@ -165,7 +165,7 @@ Partial Public Class FrmCurrencyEsal
         End If
     End Sub
     Private Sub TreeName_ma_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TreeName_ma.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         ' A click opens the search only when typing is not allowed.
         If TreeName_ma.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then TreeName_ma_ButtonClick(Nothing, Nothing)
     End Sub
@@ -174,8 +174,8 @@ Partial Public Class FrmCurrencyEsal
     ''' form 20 the party.
     ''' </summary>
     Private Sub TreeName_da_ButtonClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles TreeName_da.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeName_da_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
@@ -195,7 +195,7 @@ Partial Public Class FrmCurrencyEsal
             TempFrmSearchTree_da.SQLConditional = UserKhazenaSearchCondition("AllowChangeEsalKhazena", "a")
         ElseIf FormType_Number = 20 Then
             TempFrmSearchTree_da.SubLedgerRole = VelratoSubLedgerPickRole.Party
-            TempFrmSearchTree_da.AllowParties = SilaPartyLinkService.Active()
+            TempFrmSearchTree_da.AllowParties = VelratoPartyLinkService.Active()
         End If
 
         TempFrmSearchTree_da.ChildOnly = False
@@ -306,7 +306,7 @@ Partial Public Class FrmCurrencyEsal
         End If
     End Sub
     Private Sub TreeName_da_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TreeName_da.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         ' A click opens the search only when typing is not allowed.
         If TreeName_da.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then TreeName_da_ButtonClick(Nothing, Nothing)
     End Sub

@@ -84,7 +84,7 @@ Partial Public Class FrmCurrencyEsal
             Exit Sub
         End If
 
-        VelratoDimensionUi.PickProjectAndItem(ProjectID, ProjectName, ProjectItemID, TreeCostID_ma, TreeCostName_ma, TreeCostID_da, TreeCostName_da)
+        SilaDimensionUi.PickProjectAndItem(ProjectID, ProjectName, ProjectItemID, TreeCostID_ma, TreeCostName_ma, TreeCostID_da, TreeCostName_da)
     End Sub
 
     Private Sub ProjectName_KeyDown(sender As Object, e As KeyEventArgs) Handles ProjectName.KeyDown
@@ -94,7 +94,7 @@ Partial Public Class FrmCurrencyEsal
             ' The same guard is repeated because this is also reached from the delete button,
             ' which bypasses the ButtonClick check.
             If Not ProjectName.ReadOnly AndAlso ProjectName.Enabled Then
-                VelratoDimensionUi.ClearProject(ProjectID, ProjectName, ProjectItemID)
+                SilaDimensionUi.ClearProject(ProjectID, ProjectName, ProjectItemID)
             End If
         End If
     End Sub

@@ -14,12 +14,12 @@ Partial Public Class FrmCurrencyEsal
     ''' key.
     ''' </summary>
     Private Sub CurrName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles CurrName_da.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             CurrName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
-        If SilaDocumentEditState.BlockIfLocked(Me) Then Exit Sub
+        If VelratoDocumentEditState.BlockIfLocked(Me) Then Exit Sub
         Dim Rate As Object = OBJ.ToDec(0, Nothing)
         Dim CurrName As String = CurrName_da.Text.Trim
         '.................................
@@ -105,7 +105,7 @@ Partial Public Class FrmCurrencyEsal
         e.KeyCode = Keys.Delete Then
             ' A read-only currency cannot be reset. The attempt is reported instead.
             If CurrName_da.ReadOnly Then
-                SilaDocumentEditState.NotifyAttempt(Me)
+                VelratoDocumentEditState.NotifyAttempt(Me)
                 Exit Sub
             End If
             If CurrName_da.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
@@ -130,7 +130,7 @@ Partial Public Class FrmCurrencyEsal
     End Sub
 
     Private Sub CurrName_Click(sender As Object, e As EventArgs) Handles CurrName_da.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If CurrName_da.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             CurrName_ButtonClick(Nothing, Nothing)
         End If
@@ -151,9 +151,9 @@ Partial Public Class FrmCurrencyEsal
         ' The name field is shaded whenever the picked currency differs from the program's
         ' currency in ProgDr.
         If OBJ.ToDec(CurrID_da.Text, Nothing) <> ProgDr("CurrID") Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(CurrName_da, Color.DarkGray)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(CurrName_da, Color.DarkGray)
         Else
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(CurrName_da, Nothing)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(CurrName_da, Nothing)
         End If
     End Sub
 
@@ -184,7 +184,7 @@ Partial Public Class FrmCurrencyEsal
     End Sub
 
     Private Sub GridControl1_DoubleClick(sender As Object, e As EventArgs) Handles GridControl1.DoubleClick
-        If SilaDocumentEditState.BlockIfLocked(Me) Then Exit Sub
+        If VelratoDocumentEditState.BlockIfLocked(Me) Then Exit Sub
         If GridView1.IsDataRow(GridView1.FocusedRowHandle) Then
             ' The amount is filled only when the row's currency matches the selected one. It takes
             ' the absolute balance, so the sign never reaches the amount field.
@@ -197,7 +197,7 @@ Partial Public Class FrmCurrencyEsal
     End Sub
 
     Private Sub GridControl2_DoubleClick(sender As Object, e As EventArgs) Handles GridControl2.DoubleClick
-        If SilaDocumentEditState.BlockIfLocked(Me) Then Exit Sub
+        If VelratoDocumentEditState.BlockIfLocked(Me) Then Exit Sub
         If GridView2.IsDataRow(GridView2.FocusedRowHandle) Then
             If GridView2.GetFocusedRowCellDisplayText("CurrName") = CurrName_ma.Text.Split("-")(0).Trim Then
                 CurrEsalAlQema_ma.Text = Math.Abs(CurrencyReceiptBusinessBalance(True))

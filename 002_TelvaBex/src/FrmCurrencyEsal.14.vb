@@ -17,12 +17,12 @@ Partial Public Class FrmCurrencyEsal
     Private Sub CurrName_ma_ButtonClick(ByVal sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles CurrName_ma.ButtonClick
         ' The delete button is routed to the Delete-key reset. It is also marked so the Click
         ' handler that follows does not open the search dialog.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             CurrName_ma_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
-        If SilaDocumentEditState.BlockIfLocked(Me) Then Exit Sub
+        If VelratoDocumentEditState.BlockIfLocked(Me) Then Exit Sub
 
         Dim CurrCost_da As Object = OBJ.ToDec(0)
 
@@ -108,7 +108,7 @@ Partial Public Class FrmCurrencyEsal
         ElseIf e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete Then
 
             If CurrName_ma.ReadOnly Then
-                SilaDocumentEditState.NotifyAttempt(Me)
+                VelratoDocumentEditState.NotifyAttempt(Me)
                 Exit Sub
             End If
             ' Back or Delete resets the currency only when the combo is not in standard text
@@ -136,7 +136,7 @@ Partial Public Class FrmCurrencyEsal
     Private Sub CurrName_ma_Click(ByVal sender As Object, e As EventArgs) Handles CurrName_ma.Click
         ' This swallows the click that comes right after a delete-button press, so one press does
         ' not both reset and open the picker.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Exit Sub
         End If
         If CurrName_ma.Properties.TextEditStyle <> TextEditStyles.Standard Then
@@ -160,9 +160,9 @@ Partial Public Class FrmCurrencyEsal
         Dim DefaultColor As Drawing.Color
         ' Any currency other than ProgDr("CurrID") shows a dark-gray background.
         If OBJ.ToDec(CurrID_ma.Text) <> ProgDr("CurrID") Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(CurrName_ma, Drawing.Color.DarkGray)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(CurrName_ma, Drawing.Color.DarkGray)
         Else
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(CurrName_ma, DefaultColor)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(CurrName_ma, DefaultColor)
         End If
 
         If OBJ.ToDec(CurrID_ma.Text) = 0 Then
@@ -269,9 +269,9 @@ Partial Public Class FrmCurrencyEsal
 
     ' ____________________________________ SumCurrCost_ma_DoubleClick ____________________________________
     Private Sub SumCurrCost_ma_DoubleClick(ByVal sender As Object, e As EventArgs) Handles SumCurrCost_ma.DoubleClick
-        If SilaDocumentEditState.BlockIfLocked(Me) Then Exit Sub
+        If VelratoDocumentEditState.BlockIfLocked(Me) Then Exit Sub
         If CurrCost_ma.ReadOnly Then
-            SilaDocumentEditState.NotifyAttempt(Me)
+            VelratoDocumentEditState.NotifyAttempt(Me)
             Exit Sub
         End If
 
@@ -300,7 +300,7 @@ Partial Public Class FrmCurrencyEsal
 
     ' ____________________________________ EsalAlQema_ma_DoubleClick ____________________________________
     Private Sub EsalAlQema_ma_DoubleClick(ByVal sender As Object, e As EventArgs) Handles EsalAlQema_ma.DoubleClick
-        If SilaDocumentEditState.BlockIfLocked(Me) Then Exit Sub
+        If VelratoDocumentEditState.BlockIfLocked(Me) Then Exit Sub
 
         If OBJ.ToDec(CurrEsalAlQema_ma.Text) <> 0 And OBJ.ToDec(CurrID_ma.Text) <> SysCurrID Then
             Dim KeyInput As String = ""

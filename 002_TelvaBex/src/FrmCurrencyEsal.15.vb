@@ -10,8 +10,8 @@ Partial Public Class FrmCurrencyEsal
     Inherits DevExpress.XtraEditors.XtraForm
 
     Private Sub TreeName_Customer_ButtonClick(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles TreeName_Customer.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ' The delete button reuses the Delete-key clearing path. It is marked first so the
             ' Click that follows is consumed and does not open the search dialog.
             TreeName_Customer_KeyDown(sender, New KeyEventArgs(Keys.Delete))
@@ -60,7 +60,7 @@ Partial Public Class FrmCurrencyEsal
     Private Sub TreeName_Customer_Click(sender As Object, e As EventArgs) Handles TreeName_Customer.Click
         ' This swallows the Click raised by the delete button, so clearing the field does not
         ' reopen the search.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If TreeName_Customer.Properties.TextEditStyle = TextEditStyles.Standard Then Exit Sub
         TreeName_Customer_ButtonClick(Nothing, Nothing)
     End Sub
@@ -114,7 +114,7 @@ Partial Public Class FrmCurrencyEsal
             Function() DonDocumentLable.Visible,
             Function() SaveForApproval())
         ' التنقل بين نسخ المستند على نفس النسق الموحَّد.
-        SilaDocumentHistory.Attach(Me, PanelControl1, Function() DocumentType_Sheet,
+        VelratoDocumentHistory.Attach(Me, PanelControl1, Function() DocumentType_Sheet,
             Function() OBJ.ToDec(EsalID.Text), Function() LblTitel.Text,
             SilaDocumentHistoryStamps.Receipt, EsalID)
     End Sub
@@ -122,7 +122,7 @@ Partial Public Class FrmCurrencyEsal
     Private Sub PrintAfterShortcut()
         ' While a fast save is running, printing is deferred and this method is re-invoked later.
         If DeferWhileFastSaving(AddressOf PrintAfterShortcut) Then Exit Sub
-        If SilaDocumentKeys.InterceptPrint(Me) Then Exit Sub
+        If VelratoDocumentKeys.InterceptPrint(Me) Then Exit Sub
         BtnPrint_MouseDown(Nothing, Nothing)
     End Sub
 
@@ -136,7 +136,7 @@ Partial Public Class FrmCurrencyEsal
 
     ' ── حالة التحرير لكل مستند (مستقلة عن زر الحفظ) ──
     Private Sub AttachDocumentEditingState(sender As Object, e As EventArgs) Handles MyBase.Load
-        SilaDocumentClassificationBinding.Attach(Me, ClassificationEditor,
+        VelratoDocumentClassificationBinding.Attach(Me, ClassificationEditor,
             Function() New VelratoDocumentClassificationIdentity(
                 "receipt", OBJ.ToDec(EsalID.Text), OBJ.ToDec(DocumentType_Sheet)),
             Function() "", Sub(stored)
@@ -144,7 +144,7 @@ Partial Public Class FrmCurrencyEsal
             EsalID, DocumentWait, DonDocumentLable)
         ' Editing is allowed only for a saved document (ID > 0) that is either not waiting
         ' (DocumentWait <> 1) or has DonDocumentLable visible.
-        SilaDocumentEditState.Attach(Me,
+        VelratoDocumentEditState.Attach(Me,
             Function() OBJ.ToDec(EsalID.Text) > 0 AndAlso
                        (OBJ.ToDec(DocumentWait.Text) <> 1 OrElse DonDocumentLable.Visible),
             EsalID, DocumentWait, DonDocumentLable)
@@ -185,7 +185,7 @@ Partial Public Class FrmCurrencyEsal
         ' The tabs are built once, and later calls are no-ops.
         If _chargeTab IsNot Nothing Then Exit Sub
         Dim TabImageList As New System.ComponentModel.ComponentResourceManager(GetType(FrmCurrencyEsal))
-        Dim VisualResourses As New System.ComponentModel.ComponentResourceManager(GetType(SilaManufacturingVisuals))
+        Dim VisualResourses As New System.ComponentModel.ComponentResourceManager(GetType(VelratoManufacturingVisuals))
 
         ' حدود محتوى التبويبات: أسفل شريط القيمة/عملة الدفع (GroupDa) وأعلى
         ' شريط تأكيد التعديل (SaveStatus) إن وُجد

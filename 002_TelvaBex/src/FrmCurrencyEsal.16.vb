@@ -186,7 +186,7 @@ Partial Public Class FrmCurrencyEsal
                 CreditCurrencies, CreditAccountID)
             CreditCurrencies = Nothing
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "CurrencyReceipt.BranchBalanceDisplay", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "CurrencyReceipt.BranchBalanceDisplay", "", Nothing)
             ' The failure text is shown only if no newer refresh has started. Unlike the success
             ' path, the context key is not rechecked here.
             If Not Me.IsDisposed AndAlso Not Me.Disposing AndAlso

@@ -29,7 +29,7 @@ Partial Public Class FrmCurrencyEsal
             ' The company source, receipt key and branch are captured here, before any Await. The
             ' checks after the balance read then compare against the state at click time, not
             ' whatever the form shows later.
-            Dim SourceCompany As String = SilaReadOnlyDataLoader.CaptureCompanySource()
+            Dim SourceCompany As String = VelratoReadOnlyDataLoader.CaptureCompanySource()
             SourceKey = CLng(OBJ.ToDec(EsalID.Text, Nothing))
             DocumentType = CLng(OBJ.ToDec(DocumentType_Sheet, Nothing))
             FormType = CLng(FormType_Number)
@@ -50,14 +50,14 @@ Partial Public Class FrmCurrencyEsal
             "(SELECT DocumentType FROM TblSheet WHERE SheetID=a.DocumentType) AS __SilaReceiptType, " &
             "(SELECT CurrName FROM TblCurrency WHERE CurrID=a.CurrID_ma) AS __SilaCurrencyMa, " &
             "(SELECT CurrName FROM TblCurrency WHERE CurrID=a.CurrID_da) AS __SilaCurrencyDa, " &
-            SilaPartyLinkService.AccountDisplaySql("a.TreeID_ma", "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_ma)") & " AS TreeName_ma, " &
-            SilaPartyLinkService.AccountDisplaySql("a.TreeID_da", "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_da)") & " AS TreeName_da, " &
+            VelratoPartyLinkService.AccountDisplaySql("a.TreeID_ma", "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_ma)") & " AS TreeName_ma, " &
+            VelratoPartyLinkService.AccountDisplaySql("a.TreeID_da", "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_da)") & " AS TreeName_da, " &
             "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_Customer) AS TreeName_Customer, " &
             "(SELECT TreeCostName FROM TblTreeCost WHERE TreeCostID=a.TreeCostID_ma) AS TreeCostName_ma, (SELECT TreeCostName FROM TblTreeCost WHERE TreeCostID=a.TreeCostID_da) AS TreeCostName_da, " &
             "(SELECT ProjectName FROM TblProject WHERE ProjectID=a.ProjectID) AS ProjectName, " &
             "(SELECT BranchName FROM TblBranch WHERE BranchID=a.BranchID) AS BranchName " &
             "FROM TblEsal a WHERE EsalID=" & SourceKey & " AND DocumentType=" & DocumentType_Sheet & ""
-            Dim dt As DataTable = SilaReadOnlyDataLoader.ExecuteDataTableWithConnection(SelectQuery, 30, SourceCompany, Nothing)
+            Dim dt As DataTable = VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection(SelectQuery, 30, SourceCompany, Nothing)
             ' A rejected snapshot ends the print before any history entry or report setup, and the
             ' unused report is disposed.
             If Not CurrencyReceiptPrintSnapshotAllowed(dt, SourceKey, DocumentType, FormType, UserNo, SourceCompany) Then
@@ -83,7 +83,7 @@ Partial Public Class FrmCurrencyEsal
             Dim Adress_2 As String = ""
             Dim Note As String = ""
             Dim LogoSetting As String = ""
-            Dim Tbl As DataTable = SilaBranchInfoProvider.ReadInfo(BranchID.Text)
+            Dim Tbl As DataTable = VelratoBranchInfoProvider.ReadInfo(BranchID.Text)
             If Not IsNothing(Tbl) Then
                 If Tbl.Rows.Count > 0 Then
                     FatoraTitel = Tbl.Rows(0)("Titel").ToString
@@ -97,7 +97,7 @@ Partial Public Class FrmCurrencyEsal
                 End If
             End If
 
-            rep.Logo.ImageUrl = Application.StartupPath + "\rsc\" & SilaBranchInfoProvider.LogoFile(BranchID.Text)
+            rep.Logo.ImageUrl = Application.StartupPath + "\rsc\" & VelratoBranchInfoProvider.LogoFile(BranchID.Text)
             rep.Parameters("FatoraTitel").Value = FatoraTitel
             rep.Parameters("FatoraSubTitel").Value = FatoraSubTitel
             rep.Parameters("Adress").Value = Adress
@@ -191,7 +191,7 @@ Partial Public Class FrmCurrencyEsal
                     ' then gets no snapshot and relies on the fallback or shows no balance.
                     printBalanceSnapshot = Await SilaScopedAccountBalance.ReadCurrentAsync(SourceCompany, printBalanceAccountId, printBalanceCurrencyId, SystemCurrencyId)
                 Catch ex As Exception
-                    SilaFailureDiagnostics.Capture(ex, "CurrencyReceipt.BranchBalancePrint", "", Nothing)
+                    VelratoFailureDiagnostics.Capture(ex, "CurrencyReceipt.BranchBalancePrint", "", Nothing)
                 End Try
             End If
             ' The balance read yields the UI thread, so the branch or the saved receipt may have
@@ -222,7 +222,7 @@ Partial Public Class FrmCurrencyEsal
                                                                    companySource, accountId, currencyId, systemCurrencyIdSnapshot)
                                                            End Function)
                 Catch ex As Exception
-                    SilaFailureDiagnostics.Capture(ex, "CurrencyReceipt.PrintBalanceFallback", "", Nothing)
+                    VelratoFailureDiagnostics.Capture(ex, "CurrencyReceipt.PrintBalanceFallback", "", Nothing)
                 End Try
             End If
             ApplyCurrencyReceiptBranchBalanceOutputPolicyWithFallback(
@@ -236,7 +236,7 @@ Partial Public Class FrmCurrencyEsal
                 rep.Margins.Right = 20
                 rep.Margins.Left = 20
             End If
-            SilaNumberOutputOnly.Prepare(rep, printNumberFormat, Nothing, Nothing)
+            VelratoNumberOutputOnly.Prepare(rep, printNumberFormat, Nothing, Nothing)
 
             ' A null e means the handler was called without a mouse event, so it always prints
             ' straight to the default printer. With direct printing on, a left click prints and a

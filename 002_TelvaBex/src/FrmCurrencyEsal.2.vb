@@ -5,7 +5,7 @@ Partial Public Class FrmCurrencyEsal
         ' A refused screen closes before MyBase.OnLoad, so no Load handler runs and the
         ' branch-change hook is never attached. The overrides below then skip the base calls, so a
         ' refused form raises none of the Shown, Activated or closing events.
-        If VelratoReferenceMode.Active AndAlso VelratoReferenceMode.RefuseScreen(Me) Then
+        If SilaReferenceMode.Active AndAlso SilaReferenceMode.RefuseScreen(Me) Then
             _referenceRefused = True
             Close()
             Return
@@ -111,7 +111,7 @@ Partial Public Class FrmCurrencyEsal
         Dim grid = If(debit, GridControl2, GridControl1)
         ' Rejected rows are never bound, so they are disposed here. The grid takes ownership only
         ' on the bound path.
-        If tree <= 0 OrElse balance Is Nothing OrElse Not VelratoScopedAccountBalance.IsLocallyCurrent(balance) Then
+        If tree <= 0 OrElse balance Is Nothing OrElse Not SilaScopedAccountBalance.IsLocallyCurrent(balance) Then
             If rows IsNot Nothing Then rows.Dispose()
             scopeLabel.Visible = False
             scopeLabel.Text = "رصيد فرع العمل غير متاح"
@@ -142,7 +142,7 @@ Partial Public Class FrmCurrencyEsal
 
     Private Sub AttachCurrencyBalanceScope(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         If Not _currencyBalanceHooksAttached Then
-            AddHandler VelratoBranchSession.WorkBranchChanged, AddressOf CurrencyWorkBranchChanged
+            AddHandler SilaBranchSession.WorkBranchChanged, AddressOf CurrencyWorkBranchChanged
             _currencyBalanceHooksAttached = True
         End If
         QueueCurrencyBranchBalances()
@@ -171,13 +171,13 @@ Partial Public Class FrmCurrencyEsal
         If _currencyBalanceHooksAttached Then
             ' The event is static and would otherwise keep this disposed form reachable and keep
             ' calling it.
-            RemoveHandler VelratoBranchSession.WorkBranchChanged, AddressOf CurrencyWorkBranchChanged
+            RemoveHandler SilaBranchSession.WorkBranchChanged, AddressOf CurrencyWorkBranchChanged
         End If
         _currencyBalanceHooksAttached = False
     End Sub
 
     Private Function CurrencyReceiptBusinessBalance(ByVal debit As Boolean) As Decimal
-        Return VelratoInventoryAtomicOperations.ReadAccountBalance(
+        Return SilaInventoryAtomicOperations.ReadAccountBalance(
             TelvaBexModule.OBJ.SQLconn.ConnectionString,
             CLng(TelvaBexModule.OBJ.ToDec(If(debit, TreeID_ma.Text, TreeID_da.Text))),
             CLng(TelvaBexModule.OBJ.ToDec(If(debit, CurrID_ma.Text, CurrID_da.Text))),
@@ -213,7 +213,7 @@ Partial Public Class FrmCurrencyEsal
         Dim canUseSnapshot = Not hideBalance AndAlso
             balance IsNot Nothing AndAlso
             balance.IsComplete AndAlso
-            VelratoScopedAccountBalance.IsCurrent(balance)
+            SilaScopedAccountBalance.IsCurrent(balance)
         ' The balance is hidden when asked, or when there is neither a usable snapshot nor a
         ' fallback.
         If hideBalance OrElse (Not canUseSnapshot AndAlso Not fallbackAmount.HasValue) Then
@@ -227,7 +227,7 @@ Partial Public Class FrmCurrencyEsal
         Dim sentence = (If(amount >= 0, "الرصيد عليكـم عند طباعة الإيصال : [ ", "الرصيد لـكـم عند طباعة الإيصال : [ ") &
             amount.ToString("n3") & " ] " & currencyName)
         ' The branch name prefixes only a snapshot. A fallback amount prints without it.
-        Dim scopeLabel = If(canUseSnapshot, VelratoScopedAccountBalance.PrintBranchName(balance), "")
+        Dim scopeLabel = If(canUseSnapshot, SilaScopedAccountBalance.PrintBranchName(balance), "")
         If scopeLabel <> "" Then scopeLabel &= " — "
         report.Parameters("LblTreeMelsavel").Value = scopeLabel & sentence
 
@@ -250,7 +250,7 @@ Partial Public Class FrmCurrencyEsal
 
         Dim recordContext As VelratoPermissionContext = Nothing
         If Not VelratoReceiptPrintRecordContext.TryCreate(table.Rows(0), receiptID, sheetID, receiptType, recordContext) Then Return False
-        Return VelratoPermissionEvaluator.Evaluate(VelratoPermissionCatalog.ReceiptPermissionKey(receiptType, "Print"), recordContext).ExecuteAllowed
+        Return VelratoPermissionEvaluator.Evaluate(SilaPermissionCatalog.ReceiptPermissionKey(receiptType, "Print"), recordContext).ExecuteAllowed
     End Function
 
     Private Sub HideCurrencyNumberAliases(ByVal sender As Object, ByVal e As EventArgs) Handles GridControl1.DataSourceChanged, GridControl2.DataSourceChanged

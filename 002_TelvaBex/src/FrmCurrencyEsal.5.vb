@@ -37,11 +37,11 @@ Partial Public Class FrmCurrencyEsal
             SilaNumberDisplayHooks.ReceiptBalanceFields(),
             Sub(args) SilaNumberDisplayHooks.ReceiptLegacyDisplay(GridView2, args), Nothing)
         SilaDocumentStateMark.Attach(Me, GridControl1, LblTitel, DeletedDocumentLable, DonDocumentLable)
-        If SilaReceiptFastSave.Enabled(ProgDr) Then SilaReceiptFastSave.WarmSchemas(OBJ.SQLconn.ConnectionString)
-        SilaReceiptFastSave.PartyLeafResolver =
+        If VelratoReceiptFastSave.Enabled(ProgDr) Then VelratoReceiptFastSave.WarmSchemas(OBJ.SQLconn.ConnectionString)
+        VelratoReceiptFastSave.PartyLeafResolver =
             Function(cn, tr, partyID, controlTreeID)
-                Return SilaPartyLinkService.ResolvePostingAccountWithin(cn, tr, partyID, controlTreeID,
-                    "", SilaPartyLinkService.CurrentUserNumber())
+                Return VelratoPartyLinkService.ResolvePostingAccountWithin(cn, tr, partyID, controlTreeID,
+                    "", VelratoPartyLinkService.CurrentUserNumber())
             End Function
         SilaAccountQuickActions.Attach(TreeName_da, TreeID_da,
             Function() CurrencyEsalQuickActionContext(TreeID_da, TreeName_da, True), Nothing)
@@ -64,7 +64,7 @@ Partial Public Class FrmCurrencyEsal
             ' تحقق الحساب: دفتر المبيعات مشترك أو مرتبط بفرع واحد — دفتر لـ فرع غير
             ' مصرح للمستخدم يبقى مشاهداً (قراءة) فلا يُفتح في جلسة الإدخال.
             If Not IsNothing(DT) AndAlso DT.Rows.Count > 0 AndAlso DT.Columns.Contains("BranchID") _
-               AndAlso Not SilaBranchScope.BookAllowed(SilaDimensionTags.ToId(DT.Rows(0)("BranchID"))) Then
+               AndAlso Not VelratoBranchScope.BookAllowed(SilaDimensionTags.ToId(DT.Rows(0)("BranchID"))) Then
                 ' Clearing DT sends a book from a branch the user may not use down the same
                 ' not-found path below. The user sees the configure-a-book message, not a separate
                 ' permission message.
@@ -80,15 +80,15 @@ Partial Public Class FrmCurrencyEsal
             SelectedTblEsalNo = DT.Rows(0).Item("TblNoName")
         Else
             If FormType_Number <> 0 Then
-                Dim BookCondition As String = SilaBranchScope.BookCondition("BranchID")
+                Dim BookCondition As String = VelratoBranchScope.BookCondition("BranchID")
                 If OBJ.ToDec(User, Nothing) <> 0 Then
                     BookCondition = BookCondition & " AND SheetID IN (SELECT SheetID FROM TblGroupAndSheet WHERE GroupNo=(SELECT GroupNo FROM TblUser WHERE UserNo=" & User & "))"
                 End If
                 ' BookCondition is appended at the very end of both book queries (the table query
                 ' and the picker query). Once ORDER BY is added it must stay last, so any further
                 ' filter has to go before this step.
-                If SilaBranchScope.BookOrderKey("BranchID") <> "0" Then
-                    BookCondition = BookCondition & " ORDER BY " & SilaBranchScope.BookOrderKey("BranchID") & ", SheetID"
+                If VelratoBranchScope.BookOrderKey("BranchID") <> "0" Then
+                    BookCondition = BookCondition & " ORDER BY " & VelratoBranchScope.BookOrderKey("BranchID") & ", SheetID"
                 End If
                 DT = OBJ.GetDataTable("SELECT * FROM TblSheet WHERE Del<>1 AND DocumentType=" & FormType_Number & BookCondition)
                 If IsNothing(DT) OrElse DT.Rows.Count = 0 Then
@@ -165,7 +165,7 @@ Partial Public Class FrmCurrencyEsal
         VelratoDocumentNumbering.ApplyNumberEditor(DocumentNo, TblSheetDr)
         _sheetBranchId = If(DT.Columns.Contains("BranchID"),
                             SilaDimensionTags.ToId(TblSheetDr("BranchID")), 0L)
-        SilaBranchBookNotice.ShowOnce(Me, CLng(DocumentType_Sheet), _sheetBranchId, SaveStatus, Nothing)
+        VelratoBranchBookNotice.ShowOnce(Me, CLng(DocumentType_Sheet), _sheetBranchId, SaveStatus, Nothing)
 
         Sheet_EsalCurrID = CLng(OBJ.ToDec(TblSheetDr("EsalCurrID"), Nothing))
         Sheet_EsalTreeCostID_ma = CLng(OBJ.ToDec(TblSheetDr("EsalTreeCostID_ma"), Nothing))
@@ -182,7 +182,7 @@ Partial Public Class FrmCurrencyEsal
         ' trade places. Any other type gets neither layout.
         If FormType_Number = 20 Then
             LblTitel.Text = SelectedSheetName
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.LightSteelBlue)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.LightSteelBlue)
             TblEsalNo = SelectedTblEsalNo
             TreeID_da.Text = TempTreeID
             TreeName_da.Text = OBJ.GetValue("SELECT (TreeNum + '-' + TreeName) AS TreeName FROM TblTree WHERE TreeID=" & OBJ.ToDec(TreeID_da.Text, Nothing), "TreeName")
@@ -200,7 +200,7 @@ Partial Public Class FrmCurrencyEsal
             EsalNote.Height = 72
         ElseIf FormType_Number = 19 Then
             LblTitel.Text = SelectedSheetName
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.Orange)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.Orange)
             TblEsalNo = SelectedTblEsalNo
             GroupDa.Location = MyMaLocation
             GroupMa.Location = MyDaLocation

@@ -20,7 +20,7 @@ Partial Public Class FrmCurrencyEsal
 
         ' Charge lines rule out the quick path; a missing charge grid counts as no lines.
         If _chargeGrid IsNot Nothing AndAlso _chargeGrid.HasLines Then Return False
-        If Not SilaReceiptFastSave.Enabled(ProgDr) Then Return False
+        If Not VelratoReceiptFastSave.Enabled(ProgDr) Then Return False
         If FormType_Number <> 19 AndAlso FormType_Number <> 20 Then Return False
         If IsNothing(TreeDr) Then Return False
 
@@ -34,7 +34,7 @@ Partial Public Class FrmCurrencyEsal
 
         ' The table name goes into the request as NumberTable, so it must pass IsSafeNumberTable
         ' first.
-        If Not SilaReceiptFastSave.IsSafeNumberTable(Convert.ToString(TblEsalNo)) Then Return False
+        If Not VelratoReceiptFastSave.IsSafeNumberTable(Convert.ToString(TblEsalNo)) Then Return False
 
         ' A side with no positive account ID qualifies only if a pending party waits to be saved
         ' for it.
@@ -61,7 +61,7 @@ Partial Public Class FrmCurrencyEsal
         Dim qaidHeaderRow As DataRow = Nothing
 
         Try
-            If Not SilaReceiptFastSave.TryNewRows(OBJ.SQLconn.ConnectionString, Me, esalRow, qaidHeaderRow) Then
+            If Not VelratoReceiptFastSave.TryNewRows(OBJ.SQLconn.ConnectionString, Me, esalRow, qaidHeaderRow) Then
                 _fastSaveFallbackReason = "schema not cached"
                 Return False
             End If
@@ -161,7 +161,7 @@ Partial Public Class FrmCurrencyEsal
         ' Save runs through FastSaveGate, and CompleteFastSave gets the result. The last argument
         ' is the message shown if the save fails.
         FastSaveGate.Run(Of VelratoReceiptFastSaveResult)(
-            Function() SilaReceiptFastSave.Save(saveRequest),
+            Function() VelratoReceiptFastSave.Save(saveRequest),
             Sub(result)
                 CompleteFastSave(result, TextComment)
             End Sub,

@@ -19,10 +19,10 @@ Partial Public Class FrmCurrencyEsal
             If VelratoBranchMode.IsBranchDatabase AndAlso
                VelratoBranchMode.RefuseChargeLines(Me, OBJ.ToDec(EsalID.Text), DocumentType_Sheet, If(_chargeGrid Is Nothing OrElse Not _chargeGrid.HasLines, 0, 1), Nothing) Then Return
             If VelratoBranchMode.IsBranchDatabase AndAlso
-               VelratoBranchMode.RefuseSeededDocument(Me, VelratoBranchHeader.Receipt, OBJ.ToDec(EsalID.Text), DocumentType_Sheet) Then Return
+               VelratoBranchMode.RefuseSeededDocument(Me, SilaBranchHeader.Receipt, OBJ.ToDec(EsalID.Text), DocumentType_Sheet) Then Return
             ' This edit-state check runs before any field validation, so a locked or non-suspended
             ' receipt is refused without other prompts.
-            If Not VelratoReceiptLifecycle.CanEdit(OBJ.ToDec(EsalID.Text), OBJ.ToDec(DocumentWait.Text), DonDocumentLable.Visible, FormType_Number) Then
+            If Not SilaReceiptLifecycle.CanEdit(OBJ.ToDec(EsalID.Text), OBJ.ToDec(DocumentWait.Text), DonDocumentLable.Visible, FormType_Number) Then
                 XtraMessageBox.Show(Me, "علّق المستند وفك قفله قبل تعديله، وتأكد من صلاحية التعديل.", "حالة المستند", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Return
             End If
@@ -65,12 +65,12 @@ Partial Public Class FrmCurrencyEsal
             ' after the receipt row exists.
             _pendingChargeLines = ChargesLinesForSave()
             If _pendingChargeLines IsNot Nothing Then
-                Dim chargeError = VelratoCurrencyEsalChargeService.Validate(_pendingChargeLines, FormType_Number = 19, OBJ.ToDec(SysCurrID))
+                Dim chargeError = SilaCurrencyEsalChargeService.Validate(_pendingChargeLines, FormType_Number = 19, OBJ.ToDec(SysCurrID))
                 If chargeError <> "" Then
                     XtraMessageBox.Show(chargeError, "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Return
                 End If
-                If Not VelratoCurrencyEsalChargeService.TableExists(OBJ.SQLconn.ConnectionString) Then
+                If Not SilaCurrencyEsalChargeService.TableExists(OBJ.SQLconn.ConnectionString) Then
                     XtraMessageBox.Show("حدّث قاعدة البيانات لاستخدام العمولات.", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Return
                 End If
@@ -79,7 +79,7 @@ Partial Public Class FrmCurrencyEsal
                 If FormType_Number = 19 Then
                     ' For example, a value of 1000 with a loaded adjustment of -1000 gives a net
                     ' of 0, which is rejected. A zero adjustment skips this check.
-                    Dim pinLegs = VelratoCurrencyEsalChargeService.BuildLegs(_pendingChargeLines, True, OBJ.ToDec(SysCurrID))
+                    Dim pinLegs = SilaCurrencyEsalChargeService.BuildLegs(_pendingChargeLines, True, OBJ.ToDec(SysCurrID))
                     If pinLegs.LoadedAdjustment <> 0 AndAlso
                        OBJ.ToDec(EsalAlQema_ma.Text) + pinLegs.LoadedAdjustment <= 0 Then
                         XtraMessageBox.Show("قيمة شراء العملة بعد تحميل العمولات على التكلفة صفر أو سالبة؛ راجع السطور أو ألغِ التحميل.", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -102,8 +102,8 @@ Partial Public Class FrmCurrencyEsal
                 XtraMessageBox.Show("الرجاء التأكد من قيمة الإيصـال, القيمة غير متوازنة", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation) : Return
             End If
 
-            If Not VelratoDimensionUi.EnsureRequiredProjectForAny(RuleTreeIdMa(), RuleTreeIdDa(), ProjectID, ProjectName, ProjectItemID) Then Return
-            If Not VelratoDimensionUi.ConfirmProjectItemBudget(Me, ProjectItemID, RuleTreeIdMa(), RuleTreeIdDa(), OBJ.ToDec(EsalAlQema_ma.Text), 0D, OBJ.ToDec(DocumentType_Sheet), OBJ.ToDec(EsalID.Text)) Then Return
+            If Not SilaDimensionUi.EnsureRequiredProjectForAny(RuleTreeIdMa(), RuleTreeIdDa(), ProjectID, ProjectName, ProjectItemID) Then Return
+            If Not SilaDimensionUi.ConfirmProjectItemBudget(Me, ProjectItemID, RuleTreeIdMa(), RuleTreeIdDa(), OBJ.ToDec(EsalAlQema_ma.Text), 0D, OBJ.ToDec(DocumentType_Sheet), OBJ.ToDec(EsalID.Text)) Then Return
             ' When cost centres are required and either side is missing, users without access to
             ' cost centres, or without the change right, are stopped. Others may open the picker,
             ' and the condition is checked again afterwards.
@@ -198,11 +198,11 @@ Partial Public Class FrmCurrencyEsal
                 Else
                     ' The guard is disposed in the Finally block, so it is released on every
                     ' return that follows.
-                    guard = VelratoReceiptLifecycle.BeginEdit(OBJ.SQLconn.ConnectionString, OBJ.ToDec(EsalID.Text), DocumentType_Sheet, FormType_Number)
+                    guard = SilaReceiptLifecycle.BeginEdit(OBJ.SQLconn.ConnectionString, OBJ.ToDec(EsalID.Text), DocumentType_Sheet, FormType_Number)
                     ClassificationEditor.FlushPending()
                     ' Pending classification edits are flushed first. The editor is then reset to
                     ' the level stored for this receipt.
-                    ClassificationEditor.Level = VelratoDocumentClassificationChange.ReadStoredLevel(New VelratoDocumentClassificationIdentity("receipt", OBJ.ToDec(EsalID.Text), OBJ.ToDec(DocumentType_Sheet)))
+                    ClassificationEditor.Level = SilaDocumentClassificationChange.ReadStoredLevel(New VelratoDocumentClassificationIdentity("receipt", OBJ.ToDec(EsalID.Text), OBJ.ToDec(DocumentType_Sheet)))
                     ERR = OBJ.UpdateRowByQuery("SELECT TOP(1) * FROM TblEsal a WHERE EsalID=" & OBJ.ToDec(EsalID.Text) & "  AND DocumentType=" & DocumentType_Sheet, Me) : If ERR <> "" Then FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & vbNewLine & ERR.Trim(), "FrmCurrencyEsal.BtnSave_Click", Me, MessageBoxIcon.Error) : Return
                     ' Saving an edit always clears the delete markers and stamps the edit user,
                     ' date and time.
@@ -222,8 +222,8 @@ Partial Public Class FrmCurrencyEsal
             ' none.
             If _pendingChargeLines IsNot Nothing OrElse _chargeLoadedCount > 0 Then
                 Try
-                    VelratoCurrencyEsalChargeService.Save(OBJ.SQLconn.ConnectionString, OBJ.ToDec(EsalID.Text),
-                                                       OBJ.ToDec(DocumentType_Sheet), If(_pendingChargeLines, New List(Of VelratoCurrencyEsalChargeLine)()), OBJ.ToDec(User))
+                    SilaCurrencyEsalChargeService.Save(OBJ.SQLconn.ConnectionString, OBJ.ToDec(EsalID.Text),
+                                                       OBJ.ToDec(DocumentType_Sheet), If(_pendingChargeLines, New List(Of SilaCurrencyEsalChargeLine)()), OBJ.ToDec(User))
                     ' The count is kept equal to what was just saved, so a later save knows
                     ' whether old lines exist.
                     _chargeLoadedCount = If(_pendingChargeLines Is Nothing, 0, _pendingChargeLines.Count)

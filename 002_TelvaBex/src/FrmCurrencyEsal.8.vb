@@ -17,7 +17,7 @@ Partial Public Class FrmCurrencyEsal
         ' stops, so a delete never overlaps a save.
         If DeferWhileFastSaving(Sub() BtnDelete_Click(sender, e)) Then Exit Sub
         If VelratoBranchMode.IsBranchDatabase AndAlso
-           VelratoBranchMode.RefuseSeededDocument(Me, VelratoBranchHeader.Receipt, OBJ.ToDec(EsalID.Text), DocumentType_Sheet, True) Then Exit Sub
+           VelratoBranchMode.RefuseSeededDocument(Me, SilaBranchHeader.Receipt, OBJ.ToDec(EsalID.Text), DocumentType_Sheet, True) Then Exit Sub
         If OBJ.ToDec(EsalID.Text) = 0 Then Exit Sub
 
         If Not VelratoPermissionEvaluator.CanExecuteReceipt(FormType_Number, "Delete", showError:=True) Then
@@ -110,13 +110,13 @@ Partial Public Class FrmCurrencyEsal
     Private Sub BtnNew_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BtnNew.Click
         ' The deleted-document look is cleared before the deferral check, so it is reset even when
         ' the rest waits for a save.
-        VelratoDeletedDocumentUi.Apply(Me, False)
+        SilaDeletedDocumentUi.Apply(Me, False)
         If DeferWhileFastSaving(Sub() BtnNew_Click(sender, e)) Then Exit Sub
         ' Field changes inside this scope count as loading. ReportNew runs after the scope, and
         ' only if no outer loading scope is still open.
         Using SaveStatus.BeginLoading()
             OBJ.ClearControls(Me, "CLEAR")
-            VelratoDimensionUi.ResetDocumentBranch(BranchID, BranchName, _sheetBranchId)
+            SilaDimensionUi.ResetDocumentBranch(BranchID, BranchName, _sheetBranchId)
             _pendingPartyMa = Nothing
             _pendingPartyDa = Nothing
 
@@ -290,10 +290,10 @@ Partial Public Class FrmCurrencyEsal
             Using SaveStatus.BeginLoading()
                 headerLoaded = LoadEsalHeader()
                 ' Extra data is read in one batch, and only when the header was found.
-                If headerLoaded Then ApplyEsalExtras(VelratoFastSaveGate.ReadBatch(OBJ.SQLconn.ConnectionString, EsalExtrasQueries()), SkipSetUserHistory)
+                If headerLoaded Then ApplyEsalExtras(SilaFastSaveGate.ReadBatch(OBJ.SQLconn.ConnectionString, EsalExtrasQueries()), SkipSetUserHistory)
                 ' The deleted look is applied even when no header loaded, using whatever Del
                 ' holds.
-                VelratoDeletedDocumentUi.Apply(Me, OBJ.ToDec(Del.Text) = 1)
+                SilaDeletedDocumentUi.Apply(Me, OBJ.ToDec(Del.Text) = 1)
             End Using
             If headerLoaded Then SaveStatus.ReportLoaded()
 

@@ -25,7 +25,7 @@ Partial Public Class FrmCurrencyEsal
             End If
         End If
 
-        Dim Cond As String = SilaBranchScope.DocumentCondition("a.BranchID")
+        Dim Cond As String = VelratoBranchScope.DocumentCondition("a.BranchID")
         If Not IsNothing(UserDr) Then
             ' A nonzero user cost centre must match both the ma and da cost centres of the
             ' receipt.
@@ -204,7 +204,7 @@ Partial Public Class FrmCurrencyEsal
             ' Stepping skips receipts outside the user's branch scope and cost centre. When the
             ' permission does not show other users' receipts, it also skips receipts saved by
             ' someone else. Deleted receipts are not filtered out.
-            Dim Cond0 As String = SilaBranchScope.DocumentCondition("BranchID")
+            Dim Cond0 As String = VelratoBranchScope.DocumentCondition("BranchID")
             If Not IsNothing(UserDr) Then
                 If Not SilaPermissionEvaluator.ShowsOtherUsersReceipts(FormType_Number) Then
                     Cond0 &= " AND SaveUser=" & User
@@ -238,7 +238,7 @@ Partial Public Class FrmCurrencyEsal
     Private Sub BtnNext_Click(sender As Object, e As EventArgs) Handles BtnNext.Click
         If DeferWhileFastSaving(Sub() BtnNext_Click(sender, e)) Then Exit Sub
         Try
-            Dim Cond0 As String = SilaBranchScope.DocumentCondition("BranchID")
+            Dim Cond0 As String = VelratoBranchScope.DocumentCondition("BranchID")
             If Not IsNothing(UserDr) Then
                 If Not SilaPermissionEvaluator.ShowsOtherUsersReceipts(FormType_Number) Then
                     Cond0 &= " AND SaveUser=" & User

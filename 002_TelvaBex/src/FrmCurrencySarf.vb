@@ -339,7 +339,7 @@ Public Class FrmCurrencySarf
     printableComponentLink.Component = GridControl1
     SilaGridPrint.PrepareRightToLeft(printableComponentLink)
     printableComponentLink.RightToLeftLayout = True
-    SilaReportFrame.Apply(printableComponentLink, BuildPrintFrame())
+    VelratoReportFrame.Apply(printableComponentLink, BuildPrintFrame())
     printingSystem.ExportOptions.PrintPreview.DefaultFileName = "العملات"
     FrmReport.docViewer.DocumentSource = printableComponentLink
     FrmReport.docViewer.Refresh()

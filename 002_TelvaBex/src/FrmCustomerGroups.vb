@@ -177,7 +177,7 @@ Public Class FrmCustomerGroups
 
             printingSystem1.Links.Add(link1)
             link1.Component = GridControl1
-            VelratoGridPrint.PrepareRightToLeft(link1)
+            SilaGridPrint.PrepareRightToLeft(link1)
             link1.RightToLeftLayout = True
             VelratoReportFrame.Apply(link1, BuildPrintFrame())
             printingSystem1.ExportOptions.PrintPreview.DefaultFileName = "أسماء حسابات مجموعات العملاء"

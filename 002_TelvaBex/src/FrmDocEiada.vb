@@ -176,8 +176,8 @@ Public Class FrmDocEiada
     Private Sub EiadaTypeName_ButtonClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles EiadaTypeName.ButtonClick
         ' The clear button acts like the Delete key. The mark lets the Click event that follows be
         ' consumed instead of opening the search.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             EiadaTypeName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
@@ -205,12 +205,12 @@ Public Class FrmDocEiada
         End If
     End Sub
     Private Sub EiadaTypeName_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EiadaTypeName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
         If EiadaTypeName.Properties.TextEditStyle Then EiadaTypeName_ButtonClick(Nothing, Nothing)
     End Sub
     Private Sub EiadaName_ButtonClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles EiadaName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             EiadaName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
@@ -237,7 +237,7 @@ Public Class FrmDocEiada
         End If
     End Sub
     Private Sub EiadaName_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EiadaName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
         If EiadaName.Properties.TextEditStyle Then EiadaName_ButtonClick(Nothing, Nothing)
     End Sub
     Private Sub EiadaTypeNo_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EiadaTypeNo.TextChanged
@@ -314,7 +314,7 @@ Public Class FrmDocEiada
             Exit Sub
         End If
         ' Esc closes only with no modifier keys and only when SilaEscClose allows it.
-        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Me.Close()
             Exit Sub

@@ -590,8 +590,8 @@ Public Class FrmDoctor
         ' The delete button is marked so that the Click raised with it is swallowed by
         ' ConsumeDeleteButtonClick and does not reopen the search. Clearing reuses the Delete-key
         ' path.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             PriceName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -615,15 +615,15 @@ Public Class FrmDoctor
         End If
     End Sub
     Private Sub PriceName_Click(sender As Object, e As EventArgs) Handles PriceName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If DirectCast(PriceName.Properties, DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit).TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             PriceName_ButtonClick(Nothing, Nothing)
         End If
     End Sub
 
     Private Sub price_exam_name_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles PriceExamName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             price_exam_name_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -648,7 +648,7 @@ Public Class FrmDoctor
         End If
     End Sub
     Private Sub price_exam_name_Click(sender As Object, e As EventArgs) Handles PriceExamName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If DirectCast(PriceExamName.Properties, DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit).TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             price_exam_name_ButtonClick(Nothing, Nothing)
         End If
@@ -805,7 +805,7 @@ Public Class FrmDoctor
         If e.KeyCode = Keys.F2 Then BtnPrint_Click(Nothing, Nothing) : Exit Sub
         ' Escape closes the form only with no modifier keys held and only when
         ' SilaEscClose.ShouldClose agrees.
-        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = 0 AndAlso SilaEscClose.ShouldClose(Me) Then
+        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = 0 AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Me.Close()
             Exit Sub

@@ -46,7 +46,7 @@ Partial Public Class FrmDoctorCard
 
     Private Sub FrmDoctorCard_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         HookMedicalSuggestionEvents()
-        SilaWorkspaceThemeHelper.ApplySemanticBackground(WorklistSearch, SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor, SilaWorkspaceThemeHelper.SuccessColor, 0.18F))
+        VelratoWorkspaceThemeHelper.ApplySemanticBackground(WorklistSearch, VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, VelratoWorkspaceThemeHelper.SuccessColor, 0.18F))
         Try
             InitializeMyClinicSession()
             SetClinicalButtonsState()
@@ -54,7 +54,7 @@ Partial Public Class FrmDoctorCard
             ' The flag is set before the button state refresh so the buttons reflect the failed
             ' load.
             MedicalDataLoadFailed = True
-            WorklistStatus.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmDoctorCard.FrmDoctorCard_Load", "تعذر تجهيز مكان العمل: " & ex.Message)
+            WorklistStatus.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmDoctorCard.FrmDoctorCard_Load", "تعذر تجهيز مكان العمل: " & ex.Message)
             SetClinicalButtonsState()
         End Try
     End Sub
@@ -117,7 +117,7 @@ Partial Public Class FrmDoctorCard
                 Dim PrinterName As String = ps.PrinterName
 
                 Dim report_view As New Rpt_visit_report_A4
-                SilaReportBranding.ApplyFooter(report_view)
+                VelratoReportBranding.ApplyFooter(report_view)
                 report_view.DataSource = dt
 
 
@@ -127,7 +127,7 @@ Partial Public Class FrmDoctorCard
                 Dim SickBirthdateMonth As String = "SELECT AgeMonths FROM TblSick WHERE ISNULL(Del,0)<>1 AND SickNo=" & OBJ.ToDec(dt.Rows(0)("SickNo"), Nothing)
                 Dim AgeMonth As String = OBJ.GetValue(SickBirthdateMonth, "AgeMonths")
                 ' Age is computed from BirthDate and AgeMonths against today's date.
-                report_view.Parameters("age").Value = SilaPatientAge.PrintParameter(CDate(Birthdate), AgeMonth, Now.Date)
+                report_view.Parameters("age").Value = VelratoPatientAge.PrintParameter(CDate(Birthdate), AgeMonth, Now.Date)
                 report_view.Parameters("UserName").Value = UserCaption
                 report_view.Parameters("name1").Value = OBJ.GetValue("SELECT Titel AS name1 FROM TblInfo", "name1")
                 report_view.Parameters("name2").Value = OBJ.GetValue("SELECT SubTitel AS name2 FROM TblInfo", "name2")
@@ -161,10 +161,10 @@ Partial Public Class FrmDoctorCard
         ' Clinic changes are blocked while a patient is being shown or when the user declines
         ' leaving the current visit.
         If ShowingPatient OrElse Not ConfirmMedicalNavigation() Then Exit Sub
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
             ' Marking the delete click lets the Click handler that follows skip opening the
             ' search.
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ' Goes through the Delete key path, which clears both clinic fields unless the editor
             ' is in Standard style.
             EiadaName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
@@ -216,7 +216,7 @@ Partial Public Class FrmDoctorCard
 
     Private Sub EiadaName_Click(sender As Object, e As EventArgs) Handles EiadaName.Click
         ' Swallows the Click raised right after a delete-button press.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If Not EiadaName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             EiadaName_ButtonClick(Nothing, Nothing)
         End If

@@ -386,7 +386,7 @@ Partial Public Class FrmDoctorCard
             End If
         Next
         Using report As New RptMedicalClinicalRecord
-            SilaReportBranding.ApplyFooter(report)
+            VelratoReportBranding.ApplyFooter(report)
             report.ConfigureReport(summary, "", "Patient: " & SickName.Text & " | MRN: " & patientNo, "Patient file index generated " & Date.Now.ToString("yyyy-MM-dd HH:mm"), "Patient File Summary")
             report.CreateDocument()
             Using printTool As New ReportPrintTool(report, False)

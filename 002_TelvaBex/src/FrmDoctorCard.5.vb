@@ -119,7 +119,7 @@ Partial Public Class FrmDoctorCard
         Dim patientTable As DataTable
         Dim encounterTable As DataTable = Nothing
         Dim clinicTable As DataTable = Nothing
-        Using ds = SilaReadOnlyDataLoader.ExecuteDataSet(parts.ToArray(), 30)
+        Using ds = VelratoReadOnlyDataLoader.ExecuteDataSet(parts.ToArray(), 30)
             patientTable = ds.Tables(0)
             ' Both optional queries land at table index 1. They never both run, because
             ' loadEncounter needs patientOnly off and loadClinic needs it on, so the batch returns

@@ -294,7 +294,7 @@ Partial Public Class FrmDoctorCard
             ' using the hidden FatoraID and SickNo text.
             Dim report = If(savedEncounterId > 0, GeneralHistoryPhysicalService.LoadReport(MedicalClinicalSql.ConnectionString(), savedEncounterId), GeneralHistoryPhysicalService.LoadLegacyReport(MedicalClinicalSql.ConnectionString(), CLng(OBJ.ToDec(FatoraID.Text, Nothing)), CLng(OBJ.ToDec(SickNo.Text, Nothing))))
             Using form As New RptGeneralHistoryPhysicalExamination
-                SilaReportBranding.ApplyFooter(form)
+                VelratoReportBranding.ApplyFooter(form)
                 form.ConfigureReport(report.Sections, report.Facility, report.PatientHeader, report.EncounterHeader)
                 ' The document is built before the preview is shown.
                 form.CreateDocument()

@@ -35,7 +35,7 @@ Public Class FrmDocumentHistory
         If _request Is Nothing Then Return
         Try
             Dim loadRequest = _request
-            Dim result = Await Task.Run(Function() SilaDocumentHistory.Read(loadRequest))
+            Dim result = Await Task.Run(Function() VelratoDocumentHistory.Read(loadRequest))
             ' The form may have been closed, for example with Escape, while the read ran, so its
             ' controls must not be touched after disposal.
             If IsDisposed Then Return

@@ -198,7 +198,7 @@ Public Class FrmDownload
                 Return
             End If
 
-            SilaClientUpdateChecker.EnqueueWebServerUpdate(Offer.WebServerManifestUrl)
+            VelratoClientUpdateChecker.EnqueueWebServerUpdate(Offer.WebServerManifestUrl)
             ReportDeltaReady(result.StagedFiles, result.StagedBytes)
         Catch ex As Exception
             FallBackToInstaller("DELTA_FAILED_" & ex.GetType().Name.ToUpperInvariant())

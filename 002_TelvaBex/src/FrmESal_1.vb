@@ -28,7 +28,7 @@ Partial Public Class FrmEsal
                         " ORDER BY a.FatoraID DESC"
 
         Try
-            Dim dtEsal As DataTable = Await SilaReadOnlyDataLoader.ExecuteDataTableAsync(strSql, 30, CancellationToken.None)
+            Dim dtEsal As DataTable = Await VelratoReadOnlyDataLoader.ExecuteDataTableAsync(strSql, 30, CancellationToken.None)
             ' Checked after the await because the form may have closed, or a newer FillGrid
             ' started, while the query ran.
             If IsDisposed OrElse loadVersion <> EsalGridLoadVersion Then

@@ -454,10 +454,10 @@ Public Class FrmEiada
     End Sub
 
     Private Sub StoreName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles StoreName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
             ' Marked so the Click that follows is consumed by StoreName_Click and does not open
             ' the store search.
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             StoreName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
         Else
             SelectStore()
@@ -475,7 +475,7 @@ Public Class FrmEiada
     End Sub
 
     Private Sub StoreName_Click(sender As Object, e As EventArgs) Handles StoreName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
         If StoreName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             SelectStore()
         End If
@@ -519,7 +519,7 @@ Public Class FrmEiada
             BtnNew_Click(Nothing, Nothing)
         ElseIf e.KeyCode = Keys.F2 Then  'print grid /F2
             BtnPrint_Click(Nothing, Nothing)
-        ElseIf e.KeyCode = Keys.Escape AndAlso CInt(e.Modifiers) = 0 AndAlso SilaEscClose.ShouldClose(Me) Then
+        ElseIf e.KeyCode = Keys.Escape AndAlso CInt(e.Modifiers) = 0 AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Me.Close()
         End If

@@ -28,7 +28,7 @@ Partial Public Class FrmEsal
 
             ' The action is Create when EsalID is 0. Otherwise it is chosen from the document's
             ' waiting state, and it must match the permission checked next.
-            Dim workflowAction As String = SilaDocumentStateAction.EditActionFor(OBJ.ToDec(EsalID.Text, Nothing) = 0, OBJ.ToDec(DocumentWait.Text, Nothing))
+            Dim workflowAction As String = VelratoDocumentStateAction.EditActionFor(OBJ.ToDec(EsalID.Text, Nothing) = 0, OBJ.ToDec(DocumentWait.Text, Nothing))
             If Not SilaPermissionEvaluator.CanExecuteReceipt(FormType_Number, workflowAction, True) Then
                 XtraMessageBox.Show("عذرًا... ليست لديك صلاحية " & If(workflowAction = "Create", "إنشاء", "تعديل") & " هذا الإيصال.", "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Return
@@ -300,7 +300,7 @@ Partial Public Class FrmEsal
 
             ' Settlement status is recomputed last, after the journal and the invoice link are
             ' written, so it sees the committed amounts.
-            Dim settlementChanges As List(Of SilaInvoiceSettlementStatus.SettlementChange) = SilaInvoiceSettlementStatus.RefreshForReceiptCommitted(
+            Dim settlementChanges As List(Of VelratoInvoiceSettlementStatus.SettlementChange) = VelratoInvoiceSettlementStatus.RefreshForReceiptCommitted(
                 CLng(OBJ.ToDec(EsalID.Text, Nothing)), CLng(DocumentType_Sheet), CBool(IsAdd), Nothing)
 
             _receiptEditSaved = OBJ.ToDec(EsalID.Text, Nothing) > 0

@@ -7,8 +7,8 @@ Partial Public Class FrmEsal
         ' When the save in progress makes this return True, the click is replayed later through
         ' the lambda, so this call must exit without touching anything.
         If DeferWhileFastSaving(Sub() BtnDelete_Click(sender, e)) Then Exit Sub
-        If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseSeededDocument(Me, VelratoBranchHeader.Receipt, OBJ.ToDec(EsalID.Text, Nothing), DocumentType_Sheet, True) Then Exit Sub
-        If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseAnsweredDocument(Me, VelratoBranchHeader.Receipt, OBJ.ToDec(EsalID.Text, Nothing), DocumentType_Sheet, True) Then Exit Sub
+        If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseSeededDocument(Me, SilaBranchHeader.Receipt, OBJ.ToDec(EsalID.Text, Nothing), DocumentType_Sheet, True) Then Exit Sub
+        If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseAnsweredDocument(Me, SilaBranchHeader.Receipt, OBJ.ToDec(EsalID.Text, Nothing), DocumentType_Sheet, True) Then Exit Sub
 
 
         ' An id of zero means no receipt is loaded, so there is nothing to delete.
@@ -63,7 +63,7 @@ Partial Public Class FrmEsal
     Private Sub BtnNew_Click(sender As System.Object, e As System.EventArgs) Handles BtnNew.Click
         ' This runs before the deferral check, so it applies even when the click is replayed
         ' later.
-        VelratoDeletedDocumentUi.Apply(Me, False)
+        SilaDeletedDocumentUi.Apply(Me, False)
 
         ' A call made while a receipt is loading is not deferred.
         If Not IsLoadingEsal AndAlso DeferWhileFastSaving(Sub() BtnNew_Click(sender, e)) Then Exit Sub
@@ -81,7 +81,7 @@ Partial Public Class FrmEsal
         IsProgrammaticUpdate = True
         Try
             OBJ.ClearControls(Me, "CLEAR")
-            VelratoDimensionUi.ResetDocumentBranch(BranchID, BranchName, _sheetBranchId)
+            SilaDimensionUi.ResetDocumentBranch(BranchID, BranchName, _sheetBranchId)
             ClearReceiptPartySelection(True)
             ClearReceiptPartySelection(False)
             FocusReceiptStart()
@@ -211,7 +211,7 @@ Partial Public Class FrmEsal
             Not hideBalance _
             AndAlso balance IsNot Nothing _
             AndAlso balance.IsComplete _
-            AndAlso VelratoScopedAccountBalance.IsCurrent(balance)
+            AndAlso SilaScopedAccountBalance.IsCurrent(balance)
         Dim hasFallback As Boolean = fallbackAmount.HasValue
 
         If hideBalance OrElse (Not hasCurrentBalance AndAlso Not hasFallback) Then
@@ -227,7 +227,7 @@ Partial Public Class FrmEsal
             & Blns.ToString("n3") & " ] " & currencyName
         ' The branch prefix comes only from a current balance, so a fallback amount prints without
         ' it.
-        Dim BranchName As String = If(hasCurrentBalance, VelratoScopedAccountBalance.PrintBranchName(balance), "")
+        Dim BranchName As String = If(hasCurrentBalance, SilaScopedAccountBalance.PrintBranchName(balance), "")
         If BranchName <> "" Then
             BranchName &= " — "
         End If
@@ -273,7 +273,7 @@ Partial Public Class FrmEsal
             Return False
         End If
         Return VelratoPermissionEvaluator.Evaluate(
-            VelratoPermissionCatalog.ReceiptPermissionKey(receiptType, "Print"),
+            SilaPermissionCatalog.ReceiptPermissionKey(receiptType, "Print"),
             context, False).ExecuteAllowed
     End Function
 

@@ -74,7 +74,7 @@ Partial Public Class FrmEsal
                         End If
                         '**************************************************
 
-                        Dim SQLWhere = SilaBranchScope.DocumentCondition("a.BranchID")
+                        Dim SQLWhere = VelratoBranchScope.DocumentCondition("a.BranchID")
                         ' Both the credit and debit cost centres must equal the user's cost
                         ' centre. A voucher with only one side matching is filtered out, so the
                         ' load fails like a missing number.
@@ -90,7 +90,7 @@ Partial Public Class FrmEsal
                         ' The aliases carry the names of this form's controls. The computed
                         ' columns come before *, and every row is limited by number,
                         ' DocumentType_Sheet and the scope filters.
-                        Dim SQL As String = "Select " & SilaPartyLinkService.AccountDisplaySql("a.TreeID_ma", "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_ma)") & " As TreeName_ma, " & SilaPartyLinkService.AccountDisplaySql("a.TreeID_da", "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_da)") & " As TreeName_da, (Select TreeCostName FROM TblTreeCost WHERE TreeCostID=a.TreeCostID_ma) As TreeCostName_ma, (Select TreeCostName FROM TblTreeCost WHERE TreeCostID=a.TreeCostID_da) As TreeCostName_da, (SELECT CONVERT(nvarchar,GarmetraAmalID) + ' - ' + GarmetraAmalName FROM TblGarmetraAmal WHERE GarmetraAmalID=a.GarmetraAmalID) AS GarmetraAmalName, (SELECT GarmetraAmalState FROM TblGarmetraAmal WHERE GarmetraAmalID=a.GarmetraAmalID) AS GarmetraAmalState, (SELECT ProjectName FROM TblProject WHERE ProjectID=a.ProjectID) AS ProjectName, (SELECT BranchName FROM TblBranch WHERE BranchID=a.BranchID) AS BranchName, CurrSarf, (Select CurrName FROM TblCurrency WHERE CurrID=a.CurrID) As CurrName, (Select WelvezoDriverName FROM TblWelvezoDriver WHERE WelvezoDriverID=a.WelvezoDriverID) As WelvezoDriverName, (Select WelvezoNaqlCityName FROM TblWelvezoNaqlCity WHERE WelvezoNaqlCityID=a.WelvezoNaqlCityID) As WelvezoNaqlCityName,  * FROM TblEsal a WHERE EsalID=" & EsalID.Text & "  AND DocumentType=" & DocumentType_Sheet & "" & SQLWhere & ""
+                        Dim SQL As String = "Select " & VelratoPartyLinkService.AccountDisplaySql("a.TreeID_ma", "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_ma)") & " As TreeName_ma, " & VelratoPartyLinkService.AccountDisplaySql("a.TreeID_da", "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_da)") & " As TreeName_da, (Select TreeCostName FROM TblTreeCost WHERE TreeCostID=a.TreeCostID_ma) As TreeCostName_ma, (Select TreeCostName FROM TblTreeCost WHERE TreeCostID=a.TreeCostID_da) As TreeCostName_da, (SELECT CONVERT(nvarchar,GarmetraAmalID) + ' - ' + GarmetraAmalName FROM TblGarmetraAmal WHERE GarmetraAmalID=a.GarmetraAmalID) AS GarmetraAmalName, (SELECT GarmetraAmalState FROM TblGarmetraAmal WHERE GarmetraAmalID=a.GarmetraAmalID) AS GarmetraAmalState, (SELECT ProjectName FROM TblProject WHERE ProjectID=a.ProjectID) AS ProjectName, (SELECT BranchName FROM TblBranch WHERE BranchID=a.BranchID) AS BranchName, CurrSarf, (Select CurrName FROM TblCurrency WHERE CurrID=a.CurrID) As CurrName, (Select WelvezoDriverName FROM TblWelvezoDriver WHERE WelvezoDriverID=a.WelvezoDriverID) As WelvezoDriverName, (Select WelvezoNaqlCityName FROM TblWelvezoNaqlCity WHERE WelvezoNaqlCityID=a.WelvezoNaqlCityID) As WelvezoNaqlCityName,  * FROM TblEsal a WHERE EsalID=" & EsalID.Text & "  AND DocumentType=" & DocumentType_Sheet & "" & SQLWhere & ""
 
                         ERR = OBJ.GetDataRowByQuery(SQL, Me)
                         If ERR = "" Then
@@ -274,7 +274,7 @@ Partial Public Class FrmEsal
     Private Sub BtnPrev_Click(sender As Object, e As EventArgs) Handles BtnPrev.Click
         If DeferWhileFastSaving(Sub() BtnPrev_Click(sender, e)) Then Return
         Try
-            Dim SQLWhere = SilaBranchScope.DocumentCondition("BranchID")
+            Dim SQLWhere = VelratoBranchScope.DocumentCondition("BranchID")
             If IsNothing(UserDr) = False Then
                 ' Without this permission, only vouchers saved by the current user are listed.
                 If SilaPermissionEvaluator.ShowsOtherUsersReceipts(FormType_Number) = False Then SQLWhere &= " AND SaveUser=" & User 'عرض مستندات المستخدم فقط

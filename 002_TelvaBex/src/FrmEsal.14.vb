@@ -66,7 +66,7 @@ Partial Public Class FrmEsal
     ''' </summary>
     Private Function ParentTreeIdForRules(idEdit As Control, pending As PendingPartySide) As Decimal
         If OBJ.ToDec(idEdit.Text, Nothing) = 0 AndAlso pending IsNot Nothing Then Return pending.ControlTreeID
-        Return VelratoAccountCardMembership.ParentID(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(idEdit.Text, Nothing)))
+        Return SilaAccountCardMembership.ParentID(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(idEdit.Text, Nothing)))
     End Function
 
     ''' <summary>

@@ -191,7 +191,7 @@ Partial Public Class FrmEsal
             Exit Sub
         End If
 
-        VelratoDimensionUi.PickProjectAndItem(ProjectID, ProjectName, ProjectItemID, TreeCostID_ma, TreeCostName_ma, TreeCostID_da, TreeCostName_da)
+        SilaDimensionUi.PickProjectAndItem(ProjectID, ProjectName, ProjectItemID, TreeCostID_ma, TreeCostName_ma, TreeCostID_da, TreeCostName_da)
     End Sub
 
     Private Sub ProjectName_KeyDown(sender As Object, e As KeyEventArgs) Handles ProjectName.KeyDown
@@ -200,7 +200,7 @@ Partial Public Class FrmEsal
         ElseIf e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete Then
             ' Clearing also clears the project item, and it happens only while the box is
             ' editable.
-            If Not ProjectName.ReadOnly AndAlso ProjectName.Enabled Then VelratoDimensionUi.ClearProject(ProjectID, ProjectName, ProjectItemID)
+            If Not ProjectName.ReadOnly AndAlso ProjectName.Enabled Then SilaDimensionUi.ClearProject(ProjectID, ProjectName, ProjectItemID)
         End If
     End Sub
 

@@ -37,7 +37,7 @@ Partial Public Class FrmEsal
 
     ' *************************************** TreeMelsavel_da_DoubleClick : بداية - كشف الحساب *************************************** '
     Private Sub TreeMelsavel_da_DoubleClick(sender As Object, e As EventArgs) Handles TreeMelsavel_da.DoubleClick, TreeMelsavel_ma.DoubleClick
-        If SilaDocumentEditState.BlockIfLocked(Me) Then Exit Sub
+        If VelratoDocumentEditState.BlockIfLocked(Me) Then Exit Sub
         Dim T As TextEdit = TryCast(sender, TextEdit)
         ' A balance may be negative. The amount takes its absolute value, so it is never negative.
         CurrEsalAlQema.Text = Math.Abs(OBJ.ToDec(T.Text))
@@ -48,7 +48,7 @@ Partial Public Class FrmEsal
 
     ' *************************************** EsalAlQema_DoubleClick : بداية - ضرب القيمة *************************************** '
     Private Sub EsalAlQema_DoubleClick(sender As Object, e As EventArgs) Handles EsalAlQema.DoubleClick
-        If SilaDocumentEditState.BlockIfLocked(Me) Then Exit Sub
+        If VelratoDocumentEditState.BlockIfLocked(Me) Then Exit Sub
         ' Nothing to convert without an amount, and the system currency needs no rate. It also
         ' avoids dividing by zero below.
         If OBJ.ToDec(CurrEsalAlQema.Text) = 0 Or OBJ.ToDec(CurrID.Text) = SysCurrID Then Exit Sub
@@ -79,13 +79,13 @@ Partial Public Class FrmEsal
 
         ' The delete button is handled as a Delete key press. Marking it lets CurrName_Click
         ' swallow the click that follows, so the search dialog does not open as well.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             CurrName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
 
-        If SilaDocumentEditState.BlockIfLocked(Me) Then Exit Sub
+        If VelratoDocumentEditState.BlockIfLocked(Me) Then Exit Sub
 
         Dim CurrSarfR = OBJ.ToDec(0)
         Dim CurrText = CurrName.Text.Trim
@@ -207,7 +207,7 @@ Go:
         If e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete Then
             ' A locked currency cannot be cleared. The user is told why instead.
             If CurrName.ReadOnly = True Then
-                SilaDocumentEditState.NotifyAttempt(Me)
+                VelratoDocumentEditState.NotifyAttempt(Me)
                 Exit Sub
             End If
             ' Reset happens only when the combo is not free-typed. It falls back to the sheet
@@ -233,7 +233,7 @@ Go:
     Private Sub CurrName_Click(sender As Object, e As EventArgs) Handles CurrName.Click
         ' This is the click that comes after a delete-button press, which was already handled as
         ' Delete in CurrName_ButtonClick.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Exit Sub
         End If
         If CurrName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then Exit Sub
@@ -255,9 +255,9 @@ Go:
     Private Sub CurrID_TextChanged(sender As Object, e As EventArgs) Handles CurrID.TextChanged
         ' A gray background flags a currency other than ProgDr("CurrID").
         If OBJ.ToDec(CurrID.Text) <> ProgDr("CurrID") Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(CurrName, System.Drawing.Color.DarkGray)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(CurrName, System.Drawing.Color.DarkGray)
         Else
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(CurrName, Nothing)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(CurrName, Nothing)
         End If
     End Sub
     Private Sub CurrID_EditValueChanged(sender As Object, e As EventArgs) Handles CurrID.EditValueChanged
@@ -288,7 +288,7 @@ Go:
     End Sub
 
     Private Sub GridControl1_DoubleClick(sender As Object, e As EventArgs) Handles GridControl1.DoubleClick
-        If SilaDocumentEditState.BlockIfLocked(Me) Then Exit Sub
+        If VelratoDocumentEditState.BlockIfLocked(Me) Then Exit Sub
         ' A grid balance is copied only when the row's currency matches the selected one, so the
         ' amount stays in the receipt's currency.
         If GridView1.GetFocusedRowCellDisplayText(colCurrName) = CurrName.Text.Split("-")(0).Trim Then

@@ -199,9 +199,9 @@ Partial Public Class FrmEsal
         Dim LockSt = OBJ.ToDec(OBJ.GetValue("SELECT QaidDon FROM TblQaidNo WHERE QaidID=" & OBJ.ToDec(QaidID.Text), "QaidDon"))
         ' The required permission depends on the form type and on whether this is a lock or an
         ' unlock. It is checked only when UserDr is set.
-        Dim LockAction = SilaDocumentStateAction.LockActionFor(LockSt)
+        Dim LockAction = VelratoDocumentStateAction.LockActionFor(LockSt)
         If Not IsNothing(UserDr) AndAlso Not _
-            SilaPermissionEvaluator.CanLockDocument(SilaDocumentStateAction.ReceiptLockKey(FormType_Number, LockAction)) Then
+            SilaPermissionEvaluator.CanLockDocument(VelratoDocumentStateAction.ReceiptLockKey(FormType_Number, LockAction)) Then
             XtraMessageBox.Show("عذرًا... لا تملك صلاحية «" &
                                 If(LockAction = "Unlock", "فتح القفل", "قفل وفتح") & "» هذا النوع من المستندات.", "رسـالة",
                                 MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -248,13 +248,13 @@ Partial Public Class FrmEsal
     Private Sub GarmetraAmalName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles GarmetraAmalName.ButtonClick
         ' The delete button is marked so the Click that follows is consumed and does not reopen
         ' the picker.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             GarmetraAmalName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
         If GarmetraAmalName.ReadOnly Then
-            SilaDocumentEditState.NotifyAttempt(Me)
+            VelratoDocumentEditState.NotifyAttempt(Me)
             Exit Sub
         End If
 
@@ -348,7 +348,7 @@ Partial Public Class FrmEsal
             GarmetraAmalName_ButtonClick(Nothing, Nothing)
         ElseIf e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete Then
             If GarmetraAmalName.ReadOnly Then
-                SilaDocumentEditState.NotifyAttempt(Me)
+                VelratoDocumentEditState.NotifyAttempt(Me)
                 Exit Sub
             End If
             If GarmetraAmalName.Properties.TextEditStyle <> TextEditStyles.Standard Then
@@ -360,7 +360,7 @@ Partial Public Class FrmEsal
         End If
     End Sub
     Private Sub GarmetraAmalName_Click(sender As Object, e As EventArgs) Handles GarmetraAmalName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If GarmetraAmalName.Properties.TextEditStyle <> TextEditStyles.Standard Then
             GarmetraAmalName_ButtonClick(Nothing, Nothing)
         End If
@@ -371,13 +371,13 @@ Partial Public Class FrmEsal
     ''' </summary>
     Private Sub GarmetraAmalState_TextChanged(sender As Object, e As EventArgs) Handles GarmetraAmalState.TextChanged
         If OBJ.ToDec(GarmetraAmalState.Text) = 0 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.Empty)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.Empty)
         ElseIf OBJ.ToDec(GarmetraAmalState.Text) = 1 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.Orange)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.Orange)
         ElseIf OBJ.ToDec(GarmetraAmalState.Text) = 2 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.MediumSeaGreen)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.MediumSeaGreen)
         ElseIf OBJ.ToDec(GarmetraAmalState.Text) = 3 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.LightCoral)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.LightCoral)
         End If
 
     End Sub
@@ -410,13 +410,13 @@ Partial Public Class FrmEsal
     End Sub
     Private Sub WelvezoDriverName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) _
         Handles WelvezoDriverName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             WelvezoDriverName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
         If WelvezoDriverName.ReadOnly Then
-            SilaDocumentEditState.NotifyAttempt(Me)
+            VelratoDocumentEditState.NotifyAttempt(Me)
             Exit Sub
         End If
         Dim OldValue = WelvezoDriverName.Text.Trim
@@ -454,7 +454,7 @@ Partial Public Class FrmEsal
         End If
     End Sub
     Private Sub WelvezoDriverName_Click(sender As Object, e As EventArgs) Handles WelvezoDriverName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If WelvezoDriverName.Properties.TextEditStyle <> TextEditStyles.Standard Then
             WelvezoDriverName_ButtonClick(Nothing, Nothing)
         End If

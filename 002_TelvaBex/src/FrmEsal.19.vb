@@ -98,7 +98,7 @@ Partial Public Class FrmEsal
             Function() DonDocumentLable.Visible,
             Function() SaveForApproval())
 
-        SilaDocumentHistory.Attach(
+        VelratoDocumentHistory.Attach(
             Me, PanelControl1,
             Function() CLng(DocumentType_Sheet),
             Function() CLng(OBJ.ToDec(EsalID.Text)),
@@ -111,7 +111,7 @@ Partial Public Class FrmEsal
         ' When the print is deferred, nothing else runs now; this method passes itself so it can
         ' be called again later.
         If DeferWhileFastSaving(AddressOf PrintAfterShortcut) Then Exit Sub
-        If SilaDocumentKeys.InterceptPrint(Me) Then Exit Sub
+        If VelratoDocumentKeys.InterceptPrint(Me) Then Exit Sub
         BtnPrint_MouseDown(Nothing, Nothing)
     End Sub
 
@@ -124,7 +124,7 @@ Partial Public Class FrmEsal
     End Function
 
     Private Sub AttachDocumentEditingState(sender As Object, e As EventArgs) Handles MyBase.Load
-        SilaDocumentClassificationBinding.Attach(Me, ClassificationEditor,
+        VelratoDocumentClassificationBinding.Attach(Me, ClassificationEditor,
             Function() New VelratoDocumentClassificationIdentity("receipt", CLng(OBJ.ToDec(EsalID.Text)), CLng(OBJ.ToDec(DocumentType_Sheet))),
             Function() "",
             Sub(stored As SilaDocumentClassificationLevel)
@@ -133,7 +133,7 @@ Partial Public Class FrmEsal
 
         ' Editing state applies only to a saved receipt that is either not waiting (DocumentWait
         ' other than 1) or has DonDocumentLable visible.
-        SilaDocumentEditState.Attach(Me,
+        VelratoDocumentEditState.Attach(Me,
             Function() OBJ.ToDec(EsalID.Text) > 0 AndAlso (OBJ.ToDec(DocumentWait.Text) <> 1 OrElse DonDocumentLable.Visible),
             EsalID, DocumentWait, DonDocumentLable)
     End Sub
@@ -215,7 +215,7 @@ Partial Public Class FrmEsal
         If Not DocumentDate.EditValue Is Nothing AndAlso Not IsDBNull(DocumentDate.EditValue) AndAlso IsDate(DocumentDate.EditValue) Then defaultDate = CDate(DocumentDate.EditValue).Date
 
         ' For a Long, "<> Nothing" means "<> 0", so a sheet currency of 0 falls back to SysCurrID.
-        Dim settings = New SilaReceiptImportSettings() With {
+        Dim settings = New VelratoReceiptImportSettings() With {
             .FormType = formNo,
             .SheetID = OBJ.ToDec(DocumentType_Sheet),
             .SheetName = Convert.ToString(SelectedSheetName),
@@ -224,7 +224,7 @@ Partial Public Class FrmEsal
             .DefaultCostCenterID = costCenterID,
             .DefaultCurrencyID = If(Sheet_EsalCurrID <> Nothing, Sheet_EsalCurrID, OBJ.ToDec(SysCurrID)),
             .RequireCostCenter = (OBJ.ToDec(ProgDr("EnterTreeCost")) = 1),
-            .ProjectRequired = SilaProjectSettings.IsRequired(),
+            .ProjectRequired = VelratoProjectSettings.IsRequired(),
             .ShiftID = OBJ.ToDec(ShiftID.Text),
             .BranchID = OBJ.ToDec(BranchID.Text),
             .CanCreateAccounts = True,
@@ -243,7 +243,7 @@ Partial Public Class FrmEsal
             .AccountTypeRoots = FrmQaidMaly.SmartImportAccountTypeRoots(),
             .TreeNumberingMode = OBJ.ToDec(ProgDr("TreeType")),
             .SysCurrID = OBJ.ToDec(SysCurrID)}
-        Dim profile = New SilaReceiptsImportProfile(settings)
+        Dim profile = New VelratoReceiptsImportProfile(settings)
         dialog.ConfigureDocumentImport(profile, hostContext,
                                        Sub() ReceiptSmartCreateProductLookup(Me, profile))
         Return True
@@ -298,7 +298,7 @@ Partial Public Class FrmEsal
         If path Is Nothing Then Exit Sub
         Try
             ' The path returned by ExportReceipt is the one logged and shown to the user.
-            path = SilaDocumentExchange.ExportReceipt(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(EsalID.Text)), CLng(OBJ.ToDec(DocumentType_Sheet)), path)
+            path = VelratoDocumentExchange.ExportReceipt(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(EsalID.Text)), CLng(OBJ.ToDec(DocumentType_Sheet)), path)
             SetUserHistory(0, 0, "تصدير إلى سيلا", "تصدير [ إيصال " & If(DocumentNo.Text.Trim() <> "", DocumentNo.Text.Trim(), EsalID.Text.Trim()) & " ] إلى ملف إكسل عند الساعة: " & Now)
             ReportSilaExport(path, TryCast(sender, IWin32Window))
         Catch ex As InvalidOperationException

@@ -43,7 +43,7 @@ Partial Public Class FrmEsal
         End If
 
         Try
-            Dim balance = Await VelratoScopedAccountBalance.ReadCurrentAsync(
+            Dim balance = Await SilaScopedAccountBalance.ReadCurrentAsync(
                 OBJ.SQLconn.ConnectionString,
                 treeId,
                 currencyId,
@@ -58,7 +58,7 @@ Partial Public Class FrmEsal
                documentType <> DocumentType_Sheet OrElse
                treeId <> CLng(OBJ.ToDec(If(debit, TreeID_ma.Text, TreeID_da.Text), Nothing)) OrElse
                currencyId <> If(CLng(OBJ.ToDec(CurrID.Text, Nothing)) > 0, CLng(OBJ.ToDec(CurrID.Text, Nothing)), CLng(SysCurrID)) OrElse
-               Not VelratoScopedAccountBalance.IsLocallyCurrent(balance) Then
+               Not SilaScopedAccountBalance.IsLocallyCurrent(balance) Then
                 Return
             End If
 
@@ -101,7 +101,7 @@ Partial Public Class FrmEsal
         End If
 
         Try
-            Dim dt = Await VelratoScopedAccountBalance.ReadCurrentCurrenciesAsync(
+            Dim dt = Await SilaScopedAccountBalance.ReadCurrentCurrenciesAsync(
                 OBJ.SQLconn.ConnectionString,
                 tree,
                 CLng(SysCurrID))

@@ -92,7 +92,7 @@ Partial Public Class FrmEsal
         Dim BalanceTreeID As Long = OBJ.ToDec(Dr.Rows(0)(If(FormType = 9, "TreeID_ma", "TreeID_da")))
         Dim BalanceCurrencyID As Long = OBJ.ToDec(Dr.Rows(0)("CurrID"))
         If BalanceCurrencyID <= 0 Then BalanceCurrencyID = SysCurrID
-        Dim BalanceResult As SilaScopedAccountBalanceResult = Await VelratoScopedAccountBalance.ReadCurrentAsync(CompanySource, BalanceTreeID, BalanceCurrencyID, SysCurrID)
+        Dim BalanceResult As SilaScopedAccountBalanceResult = Await SilaScopedAccountBalance.ReadCurrentAsync(CompanySource, BalanceTreeID, BalanceCurrencyID, SysCurrID)
         ' Reading the balance awaited, so the branch and the snapshot are checked again. If either
         ' changed, the report is dropped with no message.
         If BranchID <> CurrentBranchID OrElse Not Me.ReceiptPrintSnapshotAllowed(Dr, EsalID, DocumentType, FormType, UserID, CompanySource) Then Rpt.Dispose() : Exit Sub
@@ -101,7 +101,7 @@ Partial Public Class FrmEsal
         Dim BalanceFallback As Nullable(Of Decimal) = Nothing
         ' The fallback is computed only when the balance is shown, the account is set, the session
         ' is not restricted and the scoped result is missing, incomplete or not current.
-        If Not Me.ChHideTreeMelsavel.Checked AndAlso BalanceTreeID > 0 AndAlso Not VelratoDocumentClassification.IsRestrictedSession() AndAlso (BalanceResult Is Nothing OrElse Not BalanceResult.IsComplete OrElse Not VelratoScopedAccountBalance.IsCurrent(BalanceResult)) Then
+        If Not Me.ChHideTreeMelsavel.Checked AndAlso BalanceTreeID > 0 AndAlso Not SilaDocumentClassification.IsRestrictedSession() AndAlso (BalanceResult Is Nothing OrElse Not BalanceResult.IsComplete OrElse Not SilaScopedAccountBalance.IsCurrent(BalanceResult)) Then
             Try
                 ' The background lambda reads only these copies and no form state.
                 Dim CapturedSaheehSource As String = CompanySource, CapturedBalanceTreeID As Long = BalanceTreeID, CapturedBalanceCurrencyID As Long = BalanceCurrencyID, CapturedSysCurrencyID As Long = SysCurrID
@@ -135,7 +135,7 @@ Partial Public Class FrmEsal
         If BranchID <> CurrentBranchID OrElse Not Me.ReceiptPrintSnapshotAllowed(Dr, EsalID, DocumentType, FormType, UserID, CompanySource) Then Rpt.Dispose() : Exit Sub
         ' The balance is hidden only when neither a current result nor a fallback value is
         ' available.
-        If Not VelratoScopedAccountBalance.IsCurrent(BalanceResult) AndAlso Not BalanceFallback.HasValue Then
+        If Not SilaScopedAccountBalance.IsCurrent(BalanceResult) AndAlso Not BalanceFallback.HasValue Then
             VelratoCustomerPrintFields.HideUnavailableBalance(Rpt)
         End If
 

@@ -18,7 +18,7 @@ Partial Public Class FrmEsal
         ' Closing before MyBase.OnLoad means Load handlers never run, including the branch-event
         ' subscription. The flag then makes the later overrides skip their base calls, so their
         ' events are not raised either.
-        If VelratoReferenceMode.Active AndAlso VelratoReferenceMode.RefuseScreen(Me) Then
+        If SilaReferenceMode.Active AndAlso SilaReferenceMode.RefuseScreen(Me) Then
             _referenceRefused = True
             Me.Close()
             Return
@@ -56,13 +56,13 @@ Partial Public Class FrmEsal
         ' The flag stops a second subscription if Load fires again. The event is reached through
         ' the type name, so it holds the form until the Disposed handler removes it.
         If _receiptBalanceHooksAttached Then Return
-        AddHandler VelratoBranchSession.WorkBranchChanged, AddressOf ReceiptWorkBranchChanged
+        AddHandler SilaBranchSession.WorkBranchChanged, AddressOf ReceiptWorkBranchChanged
         _receiptBalanceHooksAttached = True
     End Sub
 
     Private Sub DetachReceiptBalanceScope(sender As Object, e As EventArgs) Handles Me.Disposed
         If Not _receiptBalanceHooksAttached Then Return
-        RemoveHandler VelratoBranchSession.WorkBranchChanged, AddressOf ReceiptWorkBranchChanged
+        RemoveHandler SilaBranchSession.WorkBranchChanged, AddressOf ReceiptWorkBranchChanged
         _receiptBalanceHooksAttached = False
     End Sub
 
@@ -102,7 +102,7 @@ Partial Public Class FrmEsal
     Private Function ReceiptBusinessBalance(debit As Boolean) As Decimal
         ' A debit reads the TreeID_ma account and a credit reads TreeID_da, both in the receipt's
         ' currency and SysCurrID.
-        Return VelratoInventoryAtomicOperations.ReadAccountBalance(OBJ.SQLconn.ConnectionString, CType(OBJ.ToDec(If(debit, TreeID_ma.Text, TreeID_da.Text)), Long), CType(OBJ.ToDec(CurrID.Text), Long), CType(SysCurrID, Long))
+        Return SilaInventoryAtomicOperations.ReadAccountBalance(OBJ.SQLconn.ConnectionString, CType(OBJ.ToDec(If(debit, TreeID_ma.Text, TreeID_da.Text)), Long), CType(OBJ.ToDec(CurrID.Text), Long), CType(SysCurrID, Long))
     End Function
 
 

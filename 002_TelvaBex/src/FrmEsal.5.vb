@@ -15,7 +15,7 @@ Partial Public Class FrmEsal
         ' sheetQuery is appended straight after the DocumentType filter, so it must be empty or
         ' start with " AND ...". It is also part of the cache key, so different filters do not
         ' share cached tables.
-        Return SilaReadOnlyDataLoader.GetCachedDataTable("FrmEsal.SheetsByDocumentType|" & CStr(docTypeValue) & "|" & sheetQuery,
+        Return VelratoReadOnlyDataLoader.GetCachedDataTable("FrmEsal.SheetsByDocumentType|" & CStr(docTypeValue) & "|" & sheetQuery,
                                                          "SELECT * FROM TblSheet WHERE Del<>1 AND DocumentType=" & docTypeValue & sheetQuery,
                                                          30)
     End Function
@@ -24,21 +24,21 @@ Partial Public Class FrmEsal
         Dim id = OBJ.ToDec(treeCostId)
         ' An id of zero returns an empty name without running a query.
         If id = 0 Then Return ""
-        Return Convert.ToString(SilaReadOnlyDataLoader.GetCachedScalar("Static.TreeCostName|" & id,
+        Return Convert.ToString(VelratoReadOnlyDataLoader.GetCachedScalar("Static.TreeCostName|" & id,
                                                            "SELECT TreeCostName FROM TblTreeCost WHERE TreeCostID=" & id, 30))
     End Function
 
     Private Function GetStaticCurrencyName(ByVal currencyId As Object) As String
         Dim id = OBJ.ToDec(currencyId)
         If id = 0 Then Return ""
-        Return Convert.ToString(SilaReadOnlyDataLoader.GetCachedScalar("Static.CurrName|" & id,
+        Return Convert.ToString(VelratoReadOnlyDataLoader.GetCachedScalar("Static.CurrName|" & id,
                                                            "SELECT CurrName FROM TblCurrency WHERE CurrID=" & id, 30))
     End Function
 
     Private Function GetStaticSheetName(ByVal sheetId As Object) As String
         Dim id = OBJ.ToDec(sheetId)
         If id = 0 Then Return ""
-        Return Convert.ToString(SilaReadOnlyDataLoader.GetCachedScalar("Static.SheetName|" & id,
+        Return Convert.ToString(VelratoReadOnlyDataLoader.GetCachedScalar("Static.SheetName|" & id,
                                                            "SELECT SheetName FROM TblSheet WHERE SheetID=" & id, 30))
     End Function
 
@@ -49,17 +49,17 @@ Partial Public Class FrmEsal
         If includeTreeNum Then
             ' TreeNum and TreeName are joined with '-': TreeNum 1201 and TreeName "Cash" give
             ' "1201-Cash" before the display-name lookup.
-            Dim fullTreeName = Convert.ToString(SilaReadOnlyDataLoader.ExecuteScalar("SELECT (CONVERT(nvarchar, TreeNum) + '-' + TreeName) AS TreeName FROM TblTree WHERE TreeID=" & id, 30))
-            Return SilaPartyLinkService.AccountDisplayName(OBJ.SQLconn.ConnectionString, CLng(id), fullTreeName)
+            Dim fullTreeName = Convert.ToString(VelratoReadOnlyDataLoader.ExecuteScalar("SELECT (CONVERT(nvarchar, TreeNum) + '-' + TreeName) AS TreeName FROM TblTree WHERE TreeID=" & id, 30))
+            Return VelratoPartyLinkService.AccountDisplayName(OBJ.SQLconn.ConnectionString, CLng(id), fullTreeName)
         Else
-            Dim baseTreeName = Convert.ToString(SilaReadOnlyDataLoader.ExecuteScalar("SELECT TreeName FROM TblTree WHERE TreeID=" & id, 30))
-            Return SilaPartyLinkService.AccountDisplayName(OBJ.SQLconn.ConnectionString, CLng(id), baseTreeName)
+            Dim baseTreeName = Convert.ToString(VelratoReadOnlyDataLoader.ExecuteScalar("SELECT TreeName FROM TblTree WHERE TreeID=" & id, 30))
+            Return VelratoPartyLinkService.AccountDisplayName(OBJ.SQLconn.ConnectionString, CLng(id), baseTreeName)
         End If
     End Function
 
     Private Function HospitalAdmissionLinkAllowed() As Boolean
         ' The module scope is checked first. The permission is denied when it is not assigned.
-        If Not SilaModuleAccessService.ScopeAvailable("Hospital") Then Return False
+        If Not VelratoModuleAccessService.ScopeAvailable("Hospital") Then Return False
         Return SilaPermissionEvaluator.Evaluate("hospital.admission.access", allowByDefaultWhenNotAssigned:=False).ExecuteAllowed
     End Function
 
@@ -111,7 +111,7 @@ Partial Public Class FrmEsal
         ' The leading zero of the mobile number is dropped and the country code is prepended:
         ' ContCode "44" with MobileNo "0123" gives "44123". CustomerMaxMelsavel comes from the
         ' non-deleted group link with the highest CustomerGroupID.
-        Dim dt = SilaReadOnlyDataLoader.ExecuteDataTable(
+        Dim dt = VelratoReadOnlyDataLoader.ExecuteDataTable(
             "SELECT TOP(1) ISNULL(ContCode, N'') + CASE WHEN LEFT(ISNULL(MobileNo, N''), 1) = '0' THEN SUBSTRING(ISNULL(MobileNo, N''), 2, LEN(ISNULL(MobileNo, N'')) - 1) ELSE ISNULL(MobileNo, N'') END AS MobileNo, " &
             "(SELECT CustomerMaxMelsavel FROM TblCustomerGroup WHERE CustomerGroupID=(SELECT TOP(1) CustomerGroupID FROM TblCustomerGroupTree WHERE TreeID=" & id &
             " AND Del<>1 ORDER BY CustomerGroupID DESC)) AS CustomerMaxMelsavel " &

@@ -40,10 +40,10 @@ Partial Public Class FrmEsal
             DeletedDocumentLable, DonDocumentLable, BtnWaithigEsalMesg)
         ' The schemas are warmed only when fast save is enabled. The party resolver is assigned on
         ' every Load either way.
-        If SilaReceiptFastSave.Enabled(ProgDr) Then
-            SilaReceiptFastSave.WarmSchemas(OBJ.SQLconn.ConnectionString)
+        If VelratoReceiptFastSave.Enabled(ProgDr) Then
+            VelratoReceiptFastSave.WarmSchemas(OBJ.SQLconn.ConnectionString)
         End If
-        SilaReceiptFastSave.PartyLeafResolver = Function(partyConnection As SqlConnection, partyTransaction As SqlTransaction, partyID As Long, controlTreeID As Long) SilaPartyLinkService.ResolvePostingAccountWithin(partyConnection, partyTransaction, partyID, controlTreeID, "", SilaPartyLinkService.CurrentUserNumber())
+        VelratoReceiptFastSave.PartyLeafResolver = Function(partyConnection As SqlConnection, partyTransaction As SqlTransaction, partyID As Long, controlTreeID As Long) VelratoPartyLinkService.ResolvePostingAccountWithin(partyConnection, partyTransaction, partyID, controlTreeID, "", VelratoPartyLinkService.CurrentUserNumber())
 
         SilaAccountQuickActions.Attach(TreeName_da, TreeID_da, Function() EsalQuickActionContext(TreeID_da, TreeName_da), Nothing)
         SilaAccountQuickActions.Attach(TreeName_ma, TreeID_ma, Function() EsalQuickActionContext(TreeID_ma, TreeName_ma), Nothing)
@@ -71,17 +71,17 @@ Partial Public Class FrmEsal
                     Res = GetEsalSheetById(DocumentType_Sheet)
                     ' A book whose branch is outside the allowed scope is handled like a missing
                     ' book: the same message is shown and the form closes.
-                    If Not IsNothing(Res) AndAlso Res.Rows.Count > 0 AndAlso Res.Columns.Contains("BranchID") AndAlso Not SilaBranchScope.BookAllowed(SilaDimensionTags.ToId(Res.Rows(0)("BranchID"))) Then Res = Nothing
+                    If Not IsNothing(Res) AndAlso Res.Rows.Count > 0 AndAlso Res.Columns.Contains("BranchID") AndAlso Not VelratoBranchScope.BookAllowed(SilaDimensionTags.ToId(Res.Rows(0)("BranchID"))) Then Res = Nothing
                     If IsNothing(Res) OrElse Res.Rows.Count = 0 Then XtraMessageBox.Show("يجـب تكوين دفـتـر أولا", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning) : Me.Close() : Exit Sub
                     FormType_Number = OBJ.ToDec(Res.Rows(0)("DocumentType"))
                     SelectedSheetName = Res.Rows(0)("SheetName")
                     SelectedTblEsalNo = Res.Rows(0)("TblNoName")
                 ElseIf FormType_Number <> 0 Then
-                    Dim BookWhere As String = SilaBranchScope.BookCondition("BranchID")
+                    Dim BookWhere As String = VelratoBranchScope.BookCondition("BranchID")
                     If OBJ.ToDec(User) <> 0 Then BookWhere = BookWhere & " AND SheetID IN (SELECT SheetID FROM TblGroupAndSheet WHERE GroupNo=(SELECT GroupNo FROM TblUser WHERE UserNo=" & User & "))"
                     ' The ORDER BY goes onto BookWhere, which is also appended at the end of the
                     ' picker query, so BookWhere must stay the last piece of both queries.
-                    If SilaBranchScope.BookOrderKey("BranchID") <> "0" Then BookWhere = BookWhere & " ORDER BY " & SilaBranchScope.BookOrderKey("BranchID") & ", SheetID"
+                    If VelratoBranchScope.BookOrderKey("BranchID") <> "0" Then BookWhere = BookWhere & " ORDER BY " & VelratoBranchScope.BookOrderKey("BranchID") & ", SheetID"
                     Res = GetEsalSheetsByDocumentType(FormType_Number, BookWhere)
 
                     If IsNothing(Res) OrElse Res.Rows.Count = 0 Then XtraMessageBox.Show("لا يـوجد دفـاتر لإختيـارها, يجـب إنشاء دفاتـر أولا", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning) : Me.Close() : Exit Sub
@@ -90,7 +90,7 @@ Partial Public Class FrmEsal
                     ' that book is taken without the picker. _forceBookPicker skips this narrowing
                     ' for one Load only, because it is reset on the next line.
                     If Count > 1 AndAlso Not _forceBookPicker Then
-                        Dim SessionBook As DataRow = SilaBranchScope.SingleSessionBranchBook(Res, "BranchID")
+                        Dim SessionBook As DataRow = VelratoBranchScope.SingleSessionBranchBook(Res, "BranchID")
                         If SessionBook IsNot Nothing Then
                             Dim Filtered As DataTable = Res.Clone()
                             Filtered.ImportRow(SessionBook)
@@ -103,11 +103,11 @@ Partial Public Class FrmEsal
                     If Count > 1 Then
                         Dim Fsh As New FrmSearch()
                         Dim SQ As String = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5" &
-                                           SilaBranchScope.BookBranchPickerColumn("TblSheet.BranchID") &
+                                           VelratoBranchScope.BookBranchPickerColumn("TblSheet.BranchID") &
                                            " FROM TblSheet WHERE Del<>1 AND DocumentType=" & FormType_Number & BookWhere
                         Fsh.Query = SQ
                         Fsh.GridView1.Columns.ColumnByName("colName").Caption = "اسـم الدفتر"
-                        SilaBranchScope.ShowBookBranchColumn(Fsh)
+                        VelratoBranchScope.ShowBookBranchColumn(Fsh)
                         Fsh.Height = 400
                         Fsh.Text = "الـرجـاء إخـتـيـار دفـتـر"
                         Using Fsh
@@ -141,7 +141,7 @@ Partial Public Class FrmEsal
                 VelratoDocumentNumbering.ApplyNumberEditor(DocumentNo, NoRow)
                 _sheetBranchId = If(Res.Columns.Contains("BranchID"),
                                     SilaDimensionTags.ToId(NoRow("BranchID")), 0L)
-                SilaBranchBookNotice.ShowOnce(Me, CLng(DocumentType_Sheet), _sheetBranchId, SaveStatus, Nothing)
+                VelratoBranchBookNotice.ShowOnce(Me, CLng(DocumentType_Sheet), _sheetBranchId, SaveStatus, Nothing)
                 Sheet_EsalCurrID = OBJ.ToDec(NoRow("EsalCurrID"))
                 Sheet_EsalTreeCostID_ma = OBJ.ToDec(NoRow("EsalTreeCostID_ma"))
                 Sheet_EsalTreeCostID_da = OBJ.ToDec(NoRow("EsalTreeCostID_da"))
@@ -156,7 +156,7 @@ Partial Public Class FrmEsal
                 ReceiptBodyGrid.SetRow(GroupMa, If(FormType_Number = 9, 1, 3))
                 If FormType_Number = 8 Then
                     LblTitel.Text = SelectedSheetName
-                    SilaWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, System.Drawing.Color.MediumSeaGreen)
+                    VelratoWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, System.Drawing.Color.MediumSeaGreen)
                     TblEsalNo = SelectedTblEsalNo
                     TreeID_da.Text = TempTreeID
                     TreeName_da.Text = GetTreeDisplayName(TreeID_da.Text, True)
@@ -165,7 +165,7 @@ Partial Public Class FrmEsal
                     XtraTabPageFatora.Text = "فواتير المبيعات"
                 ElseIf FormType_Number = 9 Then
                     LblTitel.Text = SelectedSheetName
-                    SilaWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, System.Drawing.Color.LightCoral)
+                    VelratoWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, System.Drawing.Color.LightCoral)
                     TblEsalNo = SelectedTblEsalNo
                     If Not IsNothing(e) Then ReceiptBodyGrid.SetRow(GroupDa, 3) : ReceiptBodyGrid.SetRow(GroupMa, 1)
                     TreeID_ma.Text = TempTreeID
@@ -175,7 +175,7 @@ Partial Public Class FrmEsal
                     XtraTabPageFatora.Text = "فواتير المشتريات"
                 ElseIf FormType_Number = 12 Then
                     LblTitel.Text = SelectedSheetName
-                    SilaWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, System.Drawing.Color.LightBlue)
+                    VelratoWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, System.Drawing.Color.LightBlue)
                     TblEsalNo = SelectedTblEsalNo
                     TreeID_da.Text = TempTreeID
                     TreeName_da.Text = GetTreeDisplayName(TreeID_da.Text, True)

@@ -29,7 +29,7 @@ Partial Public Class FrmEsal
         ' through the normal save.
         If OBJ.ToDec(EsalID.Text) <> 0 Then Return False
 
-        If SilaReceiptFastSave.Enabled(ProgDr) = False Then Return False
+        If VelratoReceiptFastSave.Enabled(ProgDr) = False Then Return False
 
         ' Only form types 8, 9 and 12 are supported here.
         If FormType_Number <> 8 AndAlso FormType_Number <> 9 AndAlso FormType_Number <> 12 Then Return False
@@ -53,7 +53,7 @@ Partial Public Class FrmEsal
             FormType_Number = 9 AndAlso
             OBJ.ToDec(TreeDr("TreeID_AlKhasmAlMoktasab")) <= 0 Then Return False
 
-        If Not SilaReceiptFastSave.IsSafeNumberTable(Convert.ToString(TblEsalNo)) Then Return False
+        If Not VelratoReceiptFastSave.IsSafeNumberTable(Convert.ToString(TblEsalNo)) Then Return False
         ' Each side needs a real account or a party the user picked for a control account.
         If OBJ.ToDec(TreeID_ma.Text) <= 0 AndAlso _pendingPartyMa Is Nothing Then Return False
         If OBJ.ToDec(TreeID_da.Text) <= 0 AndAlso _pendingPartyDa Is Nothing Then Return False
@@ -89,7 +89,7 @@ Partial Public Class FrmEsal
         Try
             ' A False result or an exception records _fastSaveFallbackReason and returns False
             ' without starting a save. The labels set above keep their new values.
-            If Not SilaReceiptFastSave.TryNewRows(OBJ.SQLconn.ConnectionString, Me, esalRow, qaidNoRow) Then
+            If Not VelratoReceiptFastSave.TryNewRows(OBJ.SQLconn.ConnectionString, Me, esalRow, qaidNoRow) Then
                 _fastSaveFallbackReason = "schema not cached"
                 Return False
             End If
@@ -160,7 +160,7 @@ Partial Public Class FrmEsal
         ' this same operation.
         _receiptFastSaveStatusOperation = SaveStatus.BeginOperation()
         FastSaveGate.Run(
-        Function() SilaReceiptFastSave.Execute(request),
+        Function() VelratoReceiptFastSave.Execute(request),
         Sub(result) CompleteFastSave(result, EsalInfo),
         Nothing,
         "لم يتم حفظ السجل")

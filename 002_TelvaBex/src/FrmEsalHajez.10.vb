@@ -8,8 +8,8 @@ Partial Public Class FrmEsalHajez
     ''' swallowed and does not reopen the picker.
     ''' </summary>
     Private Sub TreeName_ma_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles TreeName_ma.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeName_ma_KeyDown(sender, New System.Windows.Forms.KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -98,7 +98,7 @@ Partial Public Class FrmEsalHajez
 
     Private Sub TreeName_ma_Click(sender As Object, e As EventArgs) Handles TreeName_ma.Click
         ' Swallows the Click that comes after a delete-button press.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If TreeName_ma.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             TreeName_ma_ButtonClick(Nothing, Nothing)
         End If
@@ -122,7 +122,7 @@ Partial Public Class FrmEsalHajez
         ' ResolvePendingParties all treat a non-zero TreeID_da as a real account and ignore the
         ' pending party.
         TreeID_da.Text = ""
-        TreeName_da.Text = SilaPartyLinkService.PendingDisplayName(
+        TreeName_da.Text = VelratoPartyLinkService.PendingDisplayName(
             OBJ.SQLconn.ConnectionString, picker.SelectedControlTreeID, picker.SelectedPartyName)
         MobileNo.Text = ""
         TreeMobile1.Text = ""
@@ -162,12 +162,12 @@ Partial Public Class FrmEsalHajez
             _pendingPartyDa = Nothing
             Return True
         End If
-        If Not SilaPartyLinkService.Active() Then
+        If Not VelratoPartyLinkService.Active() Then
             DevExpress.XtraEditors.XtraMessageBox.Show("الأستاذ المساعد غير مفعّل الآن؛ اختر حسابًا من القائمة.", _
                             "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return False
         End If
-        Dim accountID = SilaPartyLinkService.PeekPostingAccount(OBJ.SQLconn.ConnectionString,
+        Dim accountID = VelratoPartyLinkService.PeekPostingAccount(OBJ.SQLconn.ConnectionString,
                                                                 _pendingPartyDa.PartyID, _pendingPartyDa.ControlTreeID)
         ' When no account is found (0 or less), the party stays pending for ResolvePendingParties.
         If accountID > 0 Then
@@ -192,9 +192,9 @@ Partial Public Class FrmEsalHajez
             Return True
         End If
         Try
-            Dim postingAccountID = SilaPartyLinkService.ResolvePostingAccount(OBJ.SQLconn.ConnectionString,
+            Dim postingAccountID = VelratoPartyLinkService.ResolvePostingAccount(OBJ.SQLconn.ConnectionString,
                                                                             sideDa.PartyID, sideDa.ControlTreeID, "",
-                                                                            SilaPartyLinkService.CurrentUserNumber())
+                                                                            VelratoPartyLinkService.CurrentUserNumber())
             TreeID_da.Text = postingAccountID.ToString(System.Globalization.CultureInfo.InvariantCulture)
             TreeName_da.Text = OBJ.GetValue("SELECT TreeName FROM TblTree WHERE TreeID=" & postingAccountID, "TreeName")
         Catch ex As Exception
@@ -217,7 +217,7 @@ Partial Public Class FrmEsalHajez
         TempFrmSearchTree_da.SubLedgerRole = VelratoSubLedgerPickRole.Party
         TempFrmSearchTree_da.SubLedgerTypeHint = "Customer"
         ' Parties are offered in the picker only while the sub-ledger link service reports active.
-        TempFrmSearchTree_da.AllowParties = SilaPartyLinkService.Active()
+        TempFrmSearchTree_da.AllowParties = VelratoPartyLinkService.Active()
         TempFrmSearchTree_da.ChildOnly = False
         ' The current cost centre is passed to the picker on both sides.
         TempFrmSearchTree_da.SelectedTreeCostID = OBJ.ToDec(TreeCostID_ma.Text)
@@ -303,8 +303,8 @@ Partial Public Class FrmEsalHajez
 #Region "Project"
 
     Private Sub ProjectName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles ProjectName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ProjectName_KeyDown(sender, New System.Windows.Forms.KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -327,15 +327,15 @@ Partial Public Class FrmEsalHajez
     ''' Unlike the tree boxes, a click opens the picker regardless of TextEditStyle.
     ''' </summary>
     Private Sub ProjectName_Click(sender As Object, e As EventArgs) Handles ProjectName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         ProjectName_ButtonClick(Nothing, Nothing)
     End Sub
 #End Region
 
 #Region "TreeCost"
     Private Sub TreeCostName_ma_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles TreeCostName_ma.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeCostName_ma_KeyDown(sender, New System.Windows.Forms.KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -377,7 +377,7 @@ Partial Public Class FrmEsalHajez
     End Sub
 
     Private Sub TreeCostName_Click(sender As Object, e As EventArgs) Handles TreeCostName_ma.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If TreeCostName_ma.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             TreeCostName_ma_ButtonClick(Nothing, Nothing)
         End If

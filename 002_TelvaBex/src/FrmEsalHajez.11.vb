@@ -12,11 +12,11 @@ Partial Public Class FrmEsalHajez
         Dim _txt As TextEdit = TryCast(sender, TextEdit)
         Dim GroubBackColor As Color
         If OBJ.ToDec(_txt.Text) > 0 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(_txt, Color.LightCoral)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(_txt, Color.LightCoral)
         ElseIf OBJ.ToDec(_txt.Text) < 0 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(_txt, Color.MediumSeaGreen)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(_txt, Color.MediumSeaGreen)
         Else
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(_txt, GroubBackColor)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(_txt, GroubBackColor)
         End If
         If OBJ.ToDec(_txt.Text) = 0 Then
             GroubBackColor = _txt.BackColor
@@ -51,7 +51,7 @@ Partial Public Class FrmEsalHajez
     Private Sub AttachDocumentHistory(sender As Object, e As EventArgs) Handles MyBase.Shown
         ' The values are passed as lambdas, so the history panel reads the receipt ID and title
         ' when it needs them, not once when the form is shown.
-        SilaDocumentHistory.Attach(Me, PanelControl1,
+        VelratoDocumentHistory.Attach(Me, PanelControl1,
             Function() DocumentType_Sheet,
             Function() OBJ.ToDec(EsalID.Text),
             Function() LblTitel.Text,
@@ -376,8 +376,8 @@ Partial Public Class FrmEsalHajez
 
     Private Sub WelvezoNaqlCity_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles WelvezoNaqlCityName.ButtonClick
         ' The delete button goes through the same clearing path as pressing Delete.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             WelvezoNaqlCity_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If

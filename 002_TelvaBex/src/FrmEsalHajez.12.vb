@@ -153,7 +153,7 @@ Partial Public Class FrmEsalHajez
         frmSub.TempEsalHajez_Ma = OBJ.ToDec(EsalAlQema.Text)
         frmSub.TempTreeCostID = OBJ.ToDec(TreeCostID_ma.Text)
 
-        frmSub.TempProjectID = VelratoDimensionTags.ToId(ProjectID.Text)
+        frmSub.TempProjectID = SilaDimensionTags.ToId(ProjectID.Text)
 
         frmSub.MardodPayShra = True
         frmSub.ShowDialog(Me)

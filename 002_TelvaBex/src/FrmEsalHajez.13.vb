@@ -139,7 +139,7 @@ Partial Public Class FrmEsalHajez
                        Function()
                            ' Commit is passed as a delegate, so it runs when FastSaveThread
                            ' invokes it rather than here.
-                           Return SilaReceiptFastSave.Commit(request)
+                           Return VelratoReceiptFastSave.Commit(request)
                        End Function,
                        Sub(result As VelratoReceiptFastSaveResult)
                            ' printAfter was evaluated before the handoff, so later changes to

@@ -31,13 +31,13 @@ Partial Public Class FrmEsalHajez
         SilaDocumentStateMark.Attach(Me, GroupQema, LblTitel, DeletedDocumentLable, DonDocumentLable, BtnWaithigEsalMesg, ReturnEsalDocumentLable)
         ' Edit state is on only for a posted entry (QaidID above zero) whose done label is
         ' showing, and only for a nonzero user.
-        SilaDocumentEditState.Attach(Me, Function() OBJ.ToDec(QaidID.Text) > 0 AndAlso DonDocumentLable.Visible AndAlso OBJ.ToDec(User) <> 0, QaidID, DonDocumentLable)
+        VelratoDocumentEditState.Attach(Me, Function() OBJ.ToDec(QaidID.Text) > 0 AndAlso DonDocumentLable.Visible AndAlso OBJ.ToDec(User) <> 0, QaidID, DonDocumentLable)
         ' Entry classification: attach once.
         If Not _classificationAttached Then
             ' The flag is set before Attach, so a repeated Load never binds the classification
             ' editor twice.
             _classificationAttached = True
-            SilaDocumentClassificationBinding.Attach(Me, ClassificationEditor,
+            VelratoDocumentClassificationBinding.Attach(Me, ClassificationEditor,
                 Function() New VelratoDocumentClassificationIdentity("receipt", OBJ.ToDec(EsalID.Text), OBJ.ToDec(DocumentType_Sheet)),
                 Function() "",
                 Sub(stored) Return,
@@ -47,13 +47,13 @@ Partial Public Class FrmEsalHajez
         ' Sila Fast Save: warm the schemas here, with the concrete connection
         ' string, so pressing Save does not trigger it.  When Fast Save is
         ' disabled the warmup never runs.
-        If SilaReceiptFastSave.Enabled(ProgDr) Then
-            SilaReceiptFastSave.WarmSchemas(OBJ.SQLconn.ConnectionString)
+        If VelratoReceiptFastSave.Enabled(ProgDr) Then
+            VelratoReceiptFastSave.WarmSchemas(OBJ.SQLconn.ConnectionString)
         End If
         ' Sila Fast Save: the credit side of the receipt is resolved to its
         ' posting account within the save connection and transaction.
-        SilaReceiptFastSave.PartyLeafResolver = Function(partyConnection As SqlConnection, partyTransaction As SqlTransaction, partyID As Long, controlTreeID As Long) _
-            SilaPartyLinkService.ResolvePostingAccountWithin(partyConnection, partyTransaction, partyID, controlTreeID, "", SilaPartyLinkService.CurrentUserNumber())
+        VelratoReceiptFastSave.PartyLeafResolver = Function(partyConnection As SqlConnection, partyTransaction As SqlTransaction, partyID As Long, controlTreeID As Long) _
+            VelratoPartyLinkService.ResolvePostingAccountWithin(partyConnection, partyTransaction, partyID, controlTreeID, "", VelratoPartyLinkService.CurrentUserNumber())
 
         '---------------------------------------------------------------------
         SilaAccountQuickActions.Attach(TreeName_da, TreeID_da,
@@ -80,7 +80,7 @@ Partial Public Class FrmEsalHajez
             'Branch scope: do not open a sheet the user's branch cannot see.
             If Not IsNothing(ReadtblNumTbl) AndAlso ReadtblNumTbl.Rows.Count > 0 AndAlso _
                ReadtblNumTbl.Columns.Contains("BranchID") AndAlso _
-               Not SilaBranchScope.BookAllowed(SilaDimensionTags.ToId(ReadtblNumTbl.Rows(0)("BranchID"))) Then
+               Not VelratoBranchScope.BookAllowed(SilaDimensionTags.ToId(ReadtblNumTbl.Rows(0)("BranchID"))) Then
                 ' A sheet outside the user's branch is treated the same as a missing one and shows
                 ' the same message.
                 ReadtblNumTbl = Nothing
@@ -94,13 +94,13 @@ Partial Public Class FrmEsalHajez
             End If
         ElseIf FormType_Number <> 0 Then
             Dim SheetCondition As String
-            SheetCondition = SilaBranchScope.BookCondition("BranchID")
+            SheetCondition = VelratoBranchScope.BookCondition("BranchID")
             ' User 0 skips the group filter, so only the branch condition limits the books
             ' offered.
             If OBJ.ToDec(User) <> 0 Then SheetCondition &= " AND SheetID IN (SELECT SheetID FROM TblGroupAndSheet WHERE GroupNo=(SELECT GroupNo FROM TblUser WHERE UserNo=" & User & "))"
             ' ORDER BY has to be appended last, because SheetCondition is also added to the search
             ' query below.
-            If SilaBranchScope.BookOrderKey("BranchID") <> "0" Then SheetCondition &= " ORDER BY " & SilaBranchScope.BookOrderKey("BranchID") & ", SheetID"
+            If VelratoBranchScope.BookOrderKey("BranchID") <> "0" Then SheetCondition &= " ORDER BY " & VelratoBranchScope.BookOrderKey("BranchID") & ", SheetID"
             ReadtblNumTbl = OBJ.GetDataTable("SELECT * FROM TblSheet WHERE Del<>1 AND DocumentType=" & FormType_Number & SheetCondition)
             Dim GetNumOfDocType As Integer
             If IsNothing(ReadtblNumTbl) OrElse ReadtblNumTbl.Rows.Count = 0 Then
@@ -171,7 +171,7 @@ Partial Public Class FrmEsalHajez
             'Sheet-scoped branch requirement: one notice per book per session.
             _sheetBranchId = If(ReadtblNumTbl.Columns.Contains("BranchID"),
                                 SilaDimensionTags.ToId(row("BranchID")), 0)
-            SilaBranchBookNotice.ShowOnce(Me, CLng(DocumentType_Sheet), _sheetBranchId, SaveStatus, Nothing)
+            VelratoBranchBookNotice.ShowOnce(Me, CLng(DocumentType_Sheet), _sheetBranchId, SaveStatus, Nothing)
             ' These defaults come from the chosen sheet row, and CanUseFastSave treats a value of
             ' zero or less as not configured.
             Sheet_EsalHajezCurrID = OBJ.ToDec(row("EsalHajezCurrID"))
@@ -193,7 +193,7 @@ Partial Public Class FrmEsalHajez
             ' properties.
             If FormType_Number = 21 Then
                 LblTitel.Text = SelectedSheetName
-                SilaWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, System.Drawing.Color.LightGray)
+                VelratoWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, System.Drawing.Color.LightGray)
                 TblEsalNo = SelectedTblEsalNo
                 TreeID_da.Text = TempTreeID
                 TreeName_da.Text = OBJ.GetValue("SELECT (TreeNum + '-' + TreeName) AS TreeName FROM TblTree WHERE TreeID=" & OBJ.ToDec(TreeID_da.Text), "TreeName")
@@ -255,13 +255,13 @@ Partial Public Class FrmEsalHajez
     ''' </summary>
     Private Function CanUseFastSave() As Boolean
         If OBJ.ToDec(EsalID.Text) <> 0 Then Return False
-        If Not SilaReceiptFastSave.Enabled(ProgDr) Then Return False
+        If Not VelratoReceiptFastSave.Enabled(ProgDr) Then Return False
         ' Only the inward receipt voucher type (21) is eligible; every other
         ' receipt variant keeps the original save path.
         If FormType_Number <> 21 Then Return False
         If IsNothing(TreeDr) Then Return False
         ' The number table name from the sheet must pass the Fast Save check before it is used.
-        If Not SilaReceiptFastSave.IsSafeNumberTable(Convert.ToString(TblEsalNo)) Then Return False
+        If Not VelratoReceiptFastSave.IsSafeNumberTable(Convert.ToString(TblEsalNo)) Then Return False
         If OBJ.ToDec(TreeID_ma.Text) <= 0 Then Return False
         ' Both the Naqaba and Balady accounts must be set on the sheet.
         If Sheet_TreeID_NaqabaNisba <= 0 OrElse Sheet_TreeID_BaladyNisba <= 0 Then Return False

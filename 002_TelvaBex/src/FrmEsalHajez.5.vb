@@ -43,7 +43,7 @@ Partial Public Class FrmEsalHajez
             ' TryNewRows receives the form itself, so the audit and link fields above must already
             ' hold their values. On False the fallback reason is kept and nothing has been
             ' dispatched, but the controls keep the values written above.
-            If Not SilaReceiptFastSave.TryNewRows(OBJ.SQLconn.ConnectionString, Me, esalRow, qaidNoRow) Then
+            If Not VelratoReceiptFastSave.TryNewRows(OBJ.SQLconn.ConnectionString, Me, esalRow, qaidNoRow) Then
                 _fastSaveFallbackReason = "schema not cached"
                 Return False
             End If
@@ -134,7 +134,7 @@ Partial Public Class FrmEsalHajez
         ' The operation is begun before dispatch, and CompleteFastSave reports the saved state
         ' against this same token.
         _fastSaveStatusOperation = SaveStatus.BeginOperation()
-        FastSaveGate.Run(Function() SilaReceiptFastSave.Save(request),
+        FastSaveGate.Run(Function() VelratoReceiptFastSave.Save(request),
                          Sub(result) CompleteFastSave(result, esalInfo, hadEvent),
                          Nothing,
                          "لم يتم حفظ السجل")

@@ -24,7 +24,7 @@ Partial Public Class FrmEsalHajez
         ' every check below runs again at that time.
         If DeferWhileFastSaving(Sub() BtnSave_Click(sender, e)) Then Return
         If Not BtnSave.Enabled Then
-            SilaDocumentEditState.NotifyAttempt(Me)
+            VelratoDocumentEditState.NotifyAttempt(Me)
             Return
         End If
         ' On a branch database, RefuseSeededDocument and RefuseAnsweredDocument can stop the save

@@ -149,7 +149,7 @@ SilaBranchMode.RefuseAnsweredDocument(Me, SilaBranchHeader.Receipt, OBJ.ToDec(Es
     End Sub
 
     Private Function TreeCostNameCached(treeCostId As Long) As String
-        Dim cachedName As String = SilaInvoiceStartupCache.GetTreeCostName(treeCostId)
+        Dim cachedName As String = VelratoInvoiceStartupCache.GetTreeCostName(treeCostId)
         ' A blank cached name counts as a miss and falls back to the table.
         If cachedName <> "" Then Return cachedName
         Return OBJ.GetValue("SELECT TreeCostName FROM TblTreeCost WHERE TreeCostID=" & treeCostId, "TreeCostName")

@@ -36,7 +36,7 @@ PrintNow:
         Dim layoutBytes As Byte() = FrmReportsDesigner.LoadLayoutXmlBytesReadOnly(RepName, DocType)
         FrmReportsDesigner.ApplyLayoutFromXmlBytes(RPT, layoutBytes)
         '========================================
-        Dim sqlSTR As String = ("SELECT *, " & SilaPartyLinkService.AccountDisplaySql("a.TreeID_ma", "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_ma)") & " AS TreeName_ma, " & SilaPartyLinkService.AccountDisplaySql("a.TreeID_da", "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_da)") & " AS TreeName_da, (SELECT TreeCostName FROM TblTreeCost WHERE TreeCostID=a.TreeCostID_ma) AS TreeCostName_ma, (SELECT TreeCostName FROM TblTreeCost WHERE TreeCostID=a.TreeCostID_da) AS TreeCostName_da, (SELECT ProjectName FROM TblProject WHERE ProjectID=a.ProjectID) AS ProjectName, (SELECT BranchName FROM TblBranch WHERE BranchID=a.BranchID) AS BranchName FROM TblEsal a WHERE EsalID=" & OBJ.ToDec(EsalID.Text) & " AND DocumentType=" & DocumentType_Sheet & "")
+        Dim sqlSTR As String = ("SELECT *, " & VelratoPartyLinkService.AccountDisplaySql("a.TreeID_ma", "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_ma)") & " AS TreeName_ma, " & VelratoPartyLinkService.AccountDisplaySql("a.TreeID_da", "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_da)") & " AS TreeName_da, (SELECT TreeCostName FROM TblTreeCost WHERE TreeCostID=a.TreeCostID_ma) AS TreeCostName_ma, (SELECT TreeCostName FROM TblTreeCost WHERE TreeCostID=a.TreeCostID_da) AS TreeCostName_da, (SELECT ProjectName FROM TblProject WHERE ProjectID=a.ProjectID) AS ProjectName, (SELECT BranchName FROM TblBranch WHERE BranchID=a.BranchID) AS BranchName FROM TblEsal a WHERE EsalID=" & OBJ.ToDec(EsalID.Text) & " AND DocumentType=" & DocumentType_Sheet & "")
 
         Dim Sheet As DataTable = OBJ.GetDataTable(sqlSTR)
         ' A missing or empty row stops silently: nothing is printed or logged, and EsalPrinted is
@@ -52,7 +52,7 @@ PrintNow:
         Dim Adress_2 As String = ""
         Dim Note As String = ""
         Dim LogoSetting As String = ""
-        Dim BranchData As DataTable = SilaBranchInfoProvider.ReadInfo(BranchID.Text)
+        Dim BranchData As DataTable = VelratoBranchInfoProvider.ReadInfo(BranchID.Text)
         If Not IsNothing(BranchData) AndAlso BranchData.Rows.Count > 0 Then
             FatoraTitel = BranchData.Rows(0)("Titel").ToString()
             FatoraSubTitel = BranchData.Rows(0)("SubTitel").ToString()
@@ -63,7 +63,7 @@ PrintNow:
             Note = BranchData.Rows(0)("Note").ToString()
             LogoSetting = OBJ.ToDec(BranchData.Rows(0)("LogoSetting"))
         End If
-        RPT.Logo.ImageUrl = Application.StartupPath & "\rsc\" & SilaBranchInfoProvider.LogoFile(BranchID.Text)
+        RPT.Logo.ImageUrl = Application.StartupPath & "\rsc\" & VelratoBranchInfoProvider.LogoFile(BranchID.Text)
 
         RPT.Parameters("FatoraTitel").Value = FatoraTitel
         RPT.Parameters("FatoraSubTitel").Value = FatoraSubTitel
@@ -263,13 +263,13 @@ PrintNow:
             End If
         End If
         '========================================
-        Dim CondIDArea As String = SilaBranchScope.DocumentCondition("a.BranchID")
+        Dim CondIDArea As String = VelratoBranchScope.DocumentCondition("a.BranchID")
         If Not IsNothing(UserDr) AndAlso UserDr("TreeCostID") <> 0 Then
             CondIDArea = CondIDArea & " AND a.TreeCostID_ma=" & OBJ.ToDec(UserDr("TreeCostID")) & " AND a.TreeCostID_da=" & OBJ.ToDec(UserDr("TreeCostID"))
         End If
         '========================================
         SkipSetCurrSarf = True
-        Dim sqlSTR As String = "Select *, " & SilaPartyLinkService.AccountDisplaySql("a.TreeID_ma", "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_ma)") & " As TreeName_ma, " & SilaPartyLinkService.AccountDisplaySql("a.TreeID_da", "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_da)") & " As TreeName_da, (Select TreeCostName FROM TblTreeCost WHERE TreeCostID=a.TreeCostID_ma) As TreeCostName_ma, (Select TreeCostName FROM TblTreeCost WHERE TreeCostID=a.TreeCostID_da) As TreeCostName_da, (Select WelvezoNaqlListName FROM TblWelvezoNaqlList WHERE WelvezoNaqlListID=a.WelvezoNaqlListID) As WelvezoNaqlListName, (Select WelvezoNaqlCityName FROM TblWelvezoNaqlCity WHERE WelvezoNaqlCityID=a.WelvezoNaqlCityID) As WelvezoNaqlCityName, (SELECT ProjectName FROM TblProject WHERE ProjectID=a.ProjectID) AS ProjectName, (SELECT BranchName FROM TblBranch WHERE BranchID=a.BranchID) AS BranchName FROM TblEsal a WHERE EsalID=" & EsalID.Text & "  AND DocumentType=" & DocumentType_Sheet & "" & CondIDArea
+        Dim sqlSTR As String = "Select *, " & VelratoPartyLinkService.AccountDisplaySql("a.TreeID_ma", "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_ma)") & " As TreeName_ma, " & VelratoPartyLinkService.AccountDisplaySql("a.TreeID_da", "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_da)") & " As TreeName_da, (Select TreeCostName FROM TblTreeCost WHERE TreeCostID=a.TreeCostID_ma) As TreeCostName_ma, (Select TreeCostName FROM TblTreeCost WHERE TreeCostID=a.TreeCostID_da) As TreeCostName_da, (Select WelvezoNaqlListName FROM TblWelvezoNaqlList WHERE WelvezoNaqlListID=a.WelvezoNaqlListID) As WelvezoNaqlListName, (Select WelvezoNaqlCityName FROM TblWelvezoNaqlCity WHERE WelvezoNaqlCityID=a.WelvezoNaqlCityID) As WelvezoNaqlCityName, (SELECT ProjectName FROM TblProject WHERE ProjectID=a.ProjectID) AS ProjectName, (SELECT BranchName FROM TblBranch WHERE BranchID=a.BranchID) AS BranchName FROM TblEsal a WHERE EsalID=" & EsalID.Text & "  AND DocumentType=" & DocumentType_Sheet & "" & CondIDArea
         ERR = OBJ.GetDataRowByQuery(sqlSTR, Me)
         If ERR <> "" Then FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmEsalHajez.LoadEsalHeader", Me, MessageBoxIcon.Error)
         SkipSetCurrSarf = False

@@ -149,7 +149,7 @@ Partial Public Class FrmEsalHajez
             If Not IsNothing(UserDr) AndAlso UserDr("ChEditHaraka") = 0 Then Exit Sub
             ' The branch, owner and cost-centre filters narrow navigation to the receipts this
             ' user may see. BtnNext builds the same filters.
-            Dim ConUserCon = SilaBranchScope.DocumentCondition("BranchID")
+            Dim ConUserCon = VelratoBranchScope.DocumentCondition("BranchID")
 
             If Not IsNothing(UserDr) AndAlso UserDr("ShowAllDocument") = 0 Then
                 ConUserCon &= " AND SaveUser=" & User
@@ -186,7 +186,7 @@ Partial Public Class FrmEsalHajez
         If DeferWhileFastSaving(Sub() BtnNext_Click(sender, e)) Then Exit Sub
         Try
             If Not IsNothing(UserDr) AndAlso UserDr("ChEditHaraka") = 0 Then Exit Sub
-            Dim ConUserCon = SilaBranchScope.DocumentCondition("BranchID")
+            Dim ConUserCon = VelratoBranchScope.DocumentCondition("BranchID")
             If Not IsNothing(UserDr) AndAlso UserDr("ShowAllDocument") = 0 Then
                 ConUserCon &= " AND SaveUser=" & User
             End If

@@ -107,7 +107,7 @@ Partial Public Class FrmEsalHaraka
 
         If OBJ.ToDec(User, Nothing) <> 0 Then
             groupScope = " AND s.SheetID IN (SELECT SheetID FROM TblGroupAndSheet WHERE GroupNo IN (" &
-                         SilaWorkspaceAuthorizationService.RoleGroupNumbersSql(CLng(OBJ.ToDec(User, Nothing))) &
+                         VelratoWorkspaceAuthorizationService.RoleGroupNumbersSql(CLng(OBJ.ToDec(User, Nothing))) &
                          "))"
         End If
 
@@ -123,7 +123,7 @@ Partial Public Class FrmEsalHaraka
 
         Dim groupScope As String = String.Empty
         If OBJ.ToDec(User, Nothing) <> 0 Then
-            groupScope = " AND SheetID IN (SELECT SheetID FROM TblGroupAndSheet WHERE GroupNo IN (" & SilaWorkspaceAuthorizationService.RoleGroupNumbersSql(CLng(OBJ.ToDec(User, Nothing))) & "))"
+            groupScope = " AND SheetID IN (SELECT SheetID FROM TblGroupAndSheet WHERE GroupNo IN (" & VelratoWorkspaceAuthorizationService.RoleGroupNumbersSql(CLng(OBJ.ToDec(User, Nothing))) & "))"
         End If
 
         ' Uses the same rules as BuildWorkspaceSheetFilter for one ID: not deleted (a null Del

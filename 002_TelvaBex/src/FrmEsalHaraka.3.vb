@@ -11,8 +11,8 @@ Partial Public Class FrmEsalHaraka
     Inherits DevExpress.XtraEditors.XtraForm
 
     Private Sub TreeCostName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles TreeCostName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ' The delete button reuses the Delete-key path so clearing works the same from the
             ' button and the keyboard. The mark is consumed by the Click handler so the click that
             ' follows does not reopen the picker.
@@ -46,7 +46,7 @@ Partial Public Class FrmEsalHaraka
     End Sub
 
     Private Sub TreeCostName_Click(sender As Object, e As EventArgs) Handles TreeCostName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If TreeCostName.Properties.TextEditStyle <> TextEditStyles.Standard Then TreeCostName_ButtonClick(Nothing, Nothing)
     End Sub
     ''' <summary>
@@ -59,8 +59,8 @@ Partial Public Class FrmEsalHaraka
 
 
     Private Sub DocumentTypeName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles SheetName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             DocumentTypeName_KeyDown(sender, New System.Windows.Forms.KeyEventArgs(System.Windows.Forms.Keys.Delete))
             Exit Sub
         End If
@@ -70,7 +70,7 @@ Partial Public Class FrmEsalHaraka
             ' A non-zero user only sees books linked to their role groups; user 0 gets no group
             ' restriction.
             If OBJ.ToDec(User, Nothing) <> 0 Then
-                StrU = " AND SheetID IN (SELECT SheetID FROM TblGroupAndSheet WHERE GroupNo IN (" & SilaWorkspaceAuthorizationService.RoleGroupNumbersSql(OBJ.ToDec(User, Nothing)) & "))"
+                StrU = " AND SheetID IN (SELECT SheetID FROM TblGroupAndSheet WHERE GroupNo IN (" & VelratoWorkspaceAuthorizationService.RoleGroupNumbersSql(OBJ.ToDec(User, Nothing)) & "))"
             End If
 
             Dim frm As New FrmSearch()
@@ -81,7 +81,7 @@ Partial Public Class FrmEsalHaraka
                 baseTypes = "DocumentType IN (" & GetWorkspaceDocumentTypeCsv() & ")"
             End If
 
-            frm.Query = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5 FROM TblSheet WHERE " & baseTypes & " " & StrU & SilaBranchScope.ViewBookCondition("BranchID") & " ORDER BY SheetName "
+            frm.Query = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5 FROM TblSheet WHERE " & baseTypes & " " & StrU & VelratoBranchScope.ViewBookCondition("BranchID") & " ORDER BY SheetName "
             frm.GridView1.Columns.ColumnByName("colName").Caption = "اسـم الدفتر"
             frm.Height = 400
             frm.ShowDialog()
@@ -114,12 +114,12 @@ Partial Public Class FrmEsalHaraka
         End If
     End Sub
     Private Sub DocumentTypeName_Click(sender As Object, e As EventArgs) Handles SheetName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If SheetName.Properties.TextEditStyle <> TextEditStyles.Standard Then DocumentTypeName_ButtonClick(Nothing, Nothing)
     End Sub
     Private Sub GarmetraAmalName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles GarmetraAmalName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             GarmetraAmalName_KeyDown(sender, New System.Windows.Forms.KeyEventArgs(System.Windows.Forms.Keys.Delete))
             Exit Sub
         End If
@@ -153,20 +153,20 @@ Partial Public Class FrmEsalHaraka
     End Sub
 
     Private Sub GarmetraAmalName_Click(sender As Object, e As EventArgs) Handles GarmetraAmalName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If GarmetraAmalName.Properties.TextEditStyle <> TextEditStyles.Standard Then GarmetraAmalName_ButtonClick(Nothing, Nothing)
     End Sub
     Private Sub GarmetraAmalState_TextChanged(sender As Object, e As EventArgs) Handles GarmetraAmalState.TextChanged
         Dim BackColor As Color
         ' States 0 to 3 each set a colour; any other value leaves the background as it was.
         If OBJ.ToDec(GarmetraAmalState.Text, Nothing) = 0 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, BackColor)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, BackColor)
         ElseIf OBJ.ToDec(GarmetraAmalState.Text, Nothing) = 1 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.Orange)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.Orange)
         ElseIf OBJ.ToDec(GarmetraAmalState.Text, Nothing) = 2 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.MediumSeaGreen)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.MediumSeaGreen)
         ElseIf OBJ.ToDec(GarmetraAmalState.Text, Nothing) = 3 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.LightCoral)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.LightCoral)
         End If
 
         If OBJ.ToDec(GarmetraAmalState.Text, Nothing) = 0 Then
@@ -215,7 +215,7 @@ Partial Public Class FrmEsalHaraka
             End If
 
             strsCostCenter &= SilaDimensionTags.ProjectCondition("a.ProjectID", ProjectID.Text)
-            strsCostCenter &= SilaBranchScope.ReportFilter("a.BranchID", BranchID.Text)
+            strsCostCenter &= VelratoBranchScope.ReportFilter("a.BranchID", BranchID.Text)
 
             ' Index 0 limits results to vouchers saved by the current user.
             If EsalSaarchType.SelectedIndex = 0 Then
@@ -282,7 +282,7 @@ Partial Public Class FrmEsalHaraka
 
             ' The n3 columns are text with three decimals (1234.5 becomes "1,234.500"). The
             ' __Number_ copies keep numeric values for sorting and totals.
-            Dim dt = Await SilaReadOnlyDataLoader.ExecuteDataTableAsync("SELECT FORMAT(EsalAlQema, 'n3') AS EsalAlQema," &
+            Dim dt = Await VelratoReadOnlyDataLoader.ExecuteDataTableAsync("SELECT FORMAT(EsalAlQema, 'n3') AS EsalAlQema," &
                                 " FORMAT(EsalAlkhasm, 'n3') AS EsalAlkhasm," &
                                 " CAST(a.EsalAlQema AS decimal(28,6)) AS __Number_EsalAlQema," &
                                 " CAST(a.EsalAlkhasm AS decimal(28,6)) AS __Number_EsalAlkhasm, " &

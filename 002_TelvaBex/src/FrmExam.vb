@@ -245,7 +245,7 @@ Public Class FrmExam
 
     Private Sub BtnPrint_Click(sender As Object, e As EventArgs) Handles BtnPrint.Click
         Dim reportFrame As New VelratoReportFrameInfo With {
-            .Title = VelratoGridPrint.TitleFromCaption(Me.Text),
+            .Title = SilaGridPrint.TitleFromCaption(Me.Text),
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now
         }
@@ -256,7 +256,7 @@ Public Class FrmExam
         If OBJ.ToDec(EiadaNo.Text) <> 0 AndAlso EiadaName.Text.Trim.Length > 0 Then
             reportFrame.FilterLines.Add("القسم: " & EiadaName.Text.Trim)
         End If
-        VelratoGridPrint.ShowPreview(GridView1.GridControl, reportFrame)
+        SilaGridPrint.ShowPreview(GridView1.GridControl, reportFrame)
         SetUserHistory(0, 0, "طباعة تقرير", "طباعة [ " & Me.Text & " ]  عند الساعة: " & Now & " ")
     End Sub
 #Region "مجموعات التحكم"

@@ -66,7 +66,7 @@ Partial Public Class FrmFatora
         ' A fixed amount may not exceed draft expense lines plus the legacy total.
         Dim totalExpenses As Decimal = VelratoInvoiceExpenseService.SumExpenseLines(InvoiceExpenseDraftLines) + _expenseLegacyTotal
         Dim maximumValue As Decimal = If(manualAmount, totalExpenses, 100D)
-        If Not VelratoDecimalExpression.TryCalculate(normalizedInput, percentValue, validationError) OrElse
+        If Not SilaDecimalExpression.TryCalculate(normalizedInput, percentValue, validationError) OrElse
             percentValue < 0 OrElse percentValue > maximumValue Then
             XtraMessageBox.Show(Me, If(String.IsNullOrEmpty(validationError), If(manualAmount, "المبلغ بين صفر وإجمالي مصاريف الفاتورة (" & totalExpenses.ToString("n3") & ").", "النسبة بين صفر و100."), validationError), If(manualAmount, "المصاريف المحملة", "نسبة توزيع التكلفة"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return
@@ -199,7 +199,7 @@ Partial Public Class FrmFatora
                 ' transaction, and the transaction commits only after all of them are read.
                 Using transaction = connection.BeginTransaction(IsolationLevel.ReadCommitted)
                     Dim rowData As New DataSet()
-                    Dim stateStamp = VelratoInvoiceLineOrderService.ReadOpeningStamp(connection, transaction, invoice, sheet)
+                    Dim stateStamp = SilaInvoiceLineOrderService.ReadOpeningStamp(connection, transaction, invoice, sheet)
                     Dim orderReady = VelratoDocumentLineOrder.IsReady(connection, transaction, True)
                     Dim orderSql = VelratoDocumentLineOrder.OrderSql(connection, transaction, True, "b")
                     Dim snapshot = VelratoInvoiceDocumentPostingService.CaptureSnapshot(connection, transaction, invoice, sheet, formType, False)
@@ -207,7 +207,7 @@ Partial Public Class FrmFatora
                         Dim dt As New DataTable()
                         ' One DataTable is added per query in input order, so callers find results
                         ' by position.
-                        Using command As New SqlCommand(VelratoInvoiceLineOrderService.ApplyReadOrder(sqlQuery, orderSql), connection, transaction) With {.CommandTimeout = TypeAheadBarcodeLimit}
+                        Using command As New SqlCommand(SilaInvoiceLineOrderService.ApplyReadOrder(sqlQuery, orderSql), connection, transaction) With {.CommandTimeout = TypeAheadBarcodeLimit}
                             Using adapter As New SqlDataAdapter(command)
                                 adapter.Fill(dt)
                             End Using
@@ -239,7 +239,7 @@ Partial Public Class FrmFatora
                             loadedTable.ExtendedProperties("ManufacturingOutputNames") = manufacturingOutput
                         End If
                     Next
-                    VelratoInvoiceLineOrderService.AttachReadOrder(rowData, stateStamp, orderReady)
+                    SilaInvoiceLineOrderService.AttachReadOrder(rowData, stateStamp, orderReady)
                     transaction.Commit()
                     Return rowData
                 End Using
@@ -390,7 +390,7 @@ Partial Public Class FrmFatora
             Dim validationError As String = Nothing
             ' Parsed before the apply so the result can be checked against the confirmed quantity
             ' afterwards. Example: 2.0005 rounds to 2.001.
-            Dim parsed = VelratoDecimalExpression.TryCalculate(EntajFatoraKmia.Text, candidate, validationError)
+            Dim parsed = SilaDecimalExpression.TryCalculate(EntajFatoraKmia.Text, candidate, validationError)
             candidate = Decimal.Round(candidate, 3, MidpointRounding.AwayFromZero)
             Dim applyTask = ApplyProductionQuantityOnEnterAsync()
             ' Pumps window messages while the apply task runs, so work it posts back to this UI

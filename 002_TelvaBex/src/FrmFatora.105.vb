@@ -286,7 +286,7 @@ Partial Public Class FrmFatora
                     _pendingHeaderLineFix = Nothing
                 ElseIf _twoTripEntry IsNot Nothing Then
                     Throw New InvalidOperationException("تغيرت بيانات الفاتورة أثناء الحفظ؛ لم يُحفظ الصنف. أعد المحاولة.")
-                ElseIf useAsyncWriter AndAlso SilaStartupPerformanceSwitches.InvoiceEntryBatch AndAlso
+                ElseIf useAsyncWriter AndAlso VelratoStartupPerformanceSwitches.InvoiceEntryBatch AndAlso
                    OBJ.ToDec(FatoraID.Text) > 0 AndAlso FormType_Number <> 14 AndAlso
                    OBJ.ToDec(EntajIDNumber.Text) = 0 AndAlso
                    OBJ.ToDec(EntajItemID.Text) = 0 Then
@@ -408,7 +408,7 @@ Partial Public Class FrmFatora
             ' The retry happens once, and only for the exact stale-header reason code after the
             ' original header reloads successfully. A second failure is reported like any other.
             If ERR.Trim <> "" AndAlso
-               String.Equals(SilaFailureDiagnostics.KnownReasonCode(ERR), "SILA_INVOICE_HEADER_STALE", StringComparison.Ordinal) AndAlso
+               String.Equals(VelratoFailureDiagnostics.KnownReasonCode(ERR), "SILA_INVOICE_HEADER_STALE", StringComparison.Ordinal) AndAlso
                Await ReloadInvoiceOriginalHeaderFromDatabaseAsync(useAsyncWriter) Then
                 ERrPhone = Await UpdateItemEntryRowByQueryAsync(useAsyncWriter,
                      "SELECT * FROM TblFatora" &

@@ -19,7 +19,7 @@ Partial Public Class FrmFatora
         sql.AddRange(queries)
         sql.Add(SavedInvoiceJournalSql(context))
 
-        Dim ds As DataSet = Await SilaReadOnlyDataLoader.ExecuteCapturedReadBatchAsync(sql, context.Journal.ConnectionString, Nothing, InvoiceMinimumRowHeight, Threading.CancellationToken.None, True)
+        Dim ds As DataSet = Await VelratoReadOnlyDataLoader.ExecuteCapturedReadBatchAsync(sql, context.Journal.ConnectionString, Nothing, InvoiceMinimumRowHeight, Threading.CancellationToken.None, True)
         ' A table count that differs from the query count would shift the indexes, so it is
         ' rejected. The header must be exactly one row and must be authorized for this context.
         If Not IsInvoicePrintReadContextCurrent(context) OrElse
@@ -128,7 +128,7 @@ Partial Public Class FrmFatora
                 Return
             End If
 
-            Dim workers As DataTable = SilaMarbleWagesSheet.Technicians(pNames)
+            Dim workers As DataTable = VelratoMarbleWagesSheet.Technicians(pNames)
             ' Nothing means the choice was cancelled. A value above zero means one technician. Any
             ' other value prints all technicians.
             Dim selectedTechnicianId As Long? = AskWagesTechnician(workers)
@@ -137,7 +137,7 @@ Partial Public Class FrmFatora
             Dim technicianCaption As String = "كل الفنيين"
 
             If selectedTechnicianId.Value > 0 Then
-                Dim filteredLines As DataTable = SilaMarbleWagesSheet.ForTechnician(pNames, selectedTechnicianId.Value)
+                Dim filteredLines As DataTable = VelratoMarbleWagesSheet.ForTechnician(pNames, selectedTechnicianId.Value)
                 ' The unfiltered table is disposed here so that Finally disposes only the table
                 ' still held.
                 pNames.Dispose()
@@ -186,7 +186,7 @@ Partial Public Class FrmFatora
             End If
 
             Dim headerRow As DataRow = header.Rows(0)
-            Dim wages As New SilaMarbleWagesSheetHeader With {
+            Dim wages As New VelratoMarbleWagesSheetHeader With {
                 .InvoiceNumber = GetPrintText(headerRow, "InvoiceNumber", ""),
                 .InvoiceDate = GetPrintDateText(headerRow, "InvoiceDate", CStr(sysDate)),
                 .CustomerName = GetPrintText(headerRow, "CustomerName", ""),
@@ -196,7 +196,7 @@ Partial Public Class FrmFatora
             }
             ' Company details are optional; without a branch row the branding fields stay unset.
             If pCompany IsNot Nothing AndAlso pCompany.Rows.Count > 0 Then
-                SilaMarbleReportBrand.ApplyCompanyInfo(wages, pCompany.Rows(0))
+                VelratoMarbleReportBrand.ApplyCompanyInfo(wages, pCompany.Rows(0))
             End If
 
             Dim wagesNumberSnapshot As VelratoNumberFormat.Snapshot = VelratoNumberFormat.Capture(dbName)
@@ -221,7 +221,7 @@ Partial Public Class FrmFatora
                         Rpt.Parameters("CharTotal").Value = wages.AmountInWords
                     End If
 
-                    SilaReportBranding.ApplyFooter(Rpt)
+                    VelratoReportBranding.ApplyFooter(Rpt)
                     SilaNumberDisplayHooks.PrepareBound(Rpt)
                     Rpt.CreateDocument()
                     frm3.DocumentTitel = RptMarbleWagesSheet.ModeCaption(mode) & " رقم "

@@ -9,7 +9,7 @@ Partial Public Class FrmFatora
         Dim capturedContext As New InvoicePrintReadContext With {
             .Journal = CaptureFatoraJournalContext(),
             .Actor = CLng(OBJ.ToDec(User)),
-            .ScopeIdentity = SilaWorkspaceAuthorizationService.CurrentScopeIdentity(),
+            .ScopeIdentity = VelratoWorkspaceAuthorizationService.CurrentScopeIdentity(),
             .WorkBranchID = CurrentBranchID,
             .BaseType = CLng(FormType_Number)
         }

@@ -9,12 +9,12 @@ Partial Public Class FrmFatora
     Inherits XtraForm
 
     Private Async Function FatoraDonAsync(Optional Don As Boolean = False, Optional AllowPrint As Boolean = True) As Task(Of Boolean)
-        If _invoicePostingPreparing OrElse (If(SilaStartupPerformanceSwitches.EntryQueueCommands, IsItemEntryBusy, HasPendingItemEntry())) Then Return False
+        If _invoicePostingPreparing OrElse (If(VelratoStartupPerformanceSwitches.EntryQueueCommands, IsItemEntryBusy, HasPendingItemEntry())) Then Return False
         SyncClassificationFromStore()
         Dim expectedConnection As String = OBJ.SQLconn.ConnectionString
         Dim expectedDocumentId As Long = CLng(OBJ.ToDec(FatoraID.Text, Nothing))
         Dim expectedDocumentType As Long = CLng(DocumentType_Sheet)
-        Dim expectedUserNumber As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim expectedUserNumber As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         Dim documentVersionAtStart As Long = _shortcutDocumentVersion
         ' This flag is set before the first await so a second call hits the guard on entry. The
         ' Finally block always clears it.
@@ -44,7 +44,7 @@ Partial Public Class FrmFatora
             ' nothing is posted and the call returns False.
             If Me.IsDisposed OrElse Me.Disposing _
                 OrElse expectedConnection <> OBJ.SQLconn.ConnectionString _
-                OrElse expectedUserNumber <> SilaWorkspaceAuthorizationService.CurrentUserNumber() _
+                OrElse expectedUserNumber <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() _
                 OrElse documentVersionAtStart <> _shortcutDocumentVersion _
                 OrElse expectedDocumentId <> CLng(OBJ.ToDec(FatoraID.Text, Nothing)) _
                 OrElse expectedDocumentType <> CLng(DocumentType_Sheet) Then Return False
@@ -53,8 +53,8 @@ Partial Public Class FrmFatora
                 If Not Await EnsurePendingFatoraTotalsBeforeSaveAsync() Then Return False
             End If
             If Don Then
-                If FormType_Number = 1 AndAlso FatoraType.SelectedIndex <> 2 AndAlso InvoiceGridHasSlabLines() AndAlso Not SilaSlabSubPacks.CanSplit() Then
-                    Dim slabSplitMessage = Await Task.Run(Function() SilaSlabSubPacks.GetUnavailabilityMessage())
+                If FormType_Number = 1 AndAlso FatoraType.SelectedIndex <> 2 AndAlso InvoiceGridHasSlabLines() AndAlso Not VelratoSlabSubPacks.CanSplit() Then
+                    Dim slabSplitMessage = Await Task.Run(Function() VelratoSlabSubPacks.GetUnavailabilityMessage())
                     ' An empty message lets approval continue.
                     If slabSplitMessage.Length > 0 Then
                         XtraMessageBox.Show(Me, slabSplitMessage, "الحزم الفرعية", MessageBoxButtons.OK, MessageBoxIcon.Warning)

@@ -114,7 +114,7 @@ Partial Public Class FrmFatora
                             Dim seededDoc = SilaManufacturingBatchService.SaveDraft(sCs, sPerson, sSheet, seedBaseOutputs, ManufacturingBatchAllocationMode, ManufacturingBatchAnchorMovementID, ManufacturingBatchSnapshot)
                             ApplyManufacturingBatchDocument(seededDoc, sCs, sPerson, sSheet, Nothing, Nothing)
                         Catch exSeed As Exception
-                            SilaFailureDiagnostics.Capture(exSeed, "FrmFatora.SeedEqualEstimatedPrices", "", Nothing)
+                            VelratoFailureDiagnostics.Capture(exSeed, "FrmFatora.SeedEqualEstimatedPrices", "", Nothing)
                         End Try
                         XtraMessageBox.Show(Me, "استُكمِل السعر التقديري تلقائيًا للمنتجات: " & String.Join("، ", seeded.ToArray()) & " (توزيع متساوٍ).",
                                             "توزيع القيمة النسبية", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -374,7 +374,7 @@ Partial Public Class FrmFatora
             Dim failure As Exception = ex.GetBaseException()
             ' Only messages from these exception types reach the user. Any other failure shows the
             ' generic text.
-            FrmSilaErrorDetails.ShowFailureWithSeverity(SilaFailureDiagnostics.CustomerMessage(
+            FrmSilaErrorDetails.ShowFailureWithSeverity(VelratoFailureDiagnostics.CustomerMessage(
                 If(TypeOf failure Is InvalidOperationException OrElse
                    TypeOf failure Is ArgumentException OrElse
                    TypeOf failure Is UnauthorizedAccessException OrElse
@@ -460,7 +460,7 @@ Partial Public Class FrmFatora
                                                              ManufacturingBatchSnapshot)
             ApplyManufacturingBatchDocument(ok, cs, person, sheet, Nothing, Nothing)
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "FrmFatora.SeedTemplateEstimatedPrices", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "FrmFatora.SeedTemplateEstimatedPrices", "", Nothing)
         End Try
     End Sub
 

@@ -34,7 +34,7 @@ Partial Public Class FrmFatora
             Exit Function
         End If
         Dim TreeCostID = OBJ.ToDec(Me.TreeCostID.Text)
-        Dim BarcodeQaid = VelratoDimensionTags.QaidFragment(Me.ProjectID.Text, Me.BranchID.Text, Me.ProjectItemID.Text)
+        Dim BarcodeQaid = SilaDimensionTags.QaidFragment(Me.ProjectID.Text, Me.BranchID.Text, Me.ProjectItemID.Text)
         Dim CurrID As Long = OBJ.ToDec(Me.CurrID.Text)
         Dim CurrSarf As Decimal = OBJ.ToDec(Me.CurrSarf.Text)
         Dim Note As String = ""

@@ -7,7 +7,7 @@ Partial Public Class FrmFatora
     Inherits DevExpress.XtraEditors.XtraForm
 
     Private Async Function LoadInvoiceInitialStateAsync(ByVal sender As Object, ByVal e As EventArgs) As Task(Of Boolean)
-        VelratoPendingDocumentWatermark.Attach(GridControl1, AddressOf HasPendingDocumentWatermark, BtnWaithigFatoraMesg)
+        SilaPendingDocumentWatermark.Attach(GridControl1, AddressOf HasPendingDocumentWatermark, BtnWaithigFatoraMesg)
         VelratoDocumentStateMark.Attach(Me, GridControl1, LblTitel, DeletedDocumentLable, DonDocumentLable, BtnWaithigFatoraMesg)
 
         EnsureItemPickerEditors()

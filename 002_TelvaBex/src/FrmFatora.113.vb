@@ -158,7 +158,7 @@ Partial Public Class FrmFatora
                     Dim printQuery As String = BuildFatoraPrintQuery(AddedPrint, CurrentFatoraId, CurrentReadContext.Journal.DocumentType, printFilter, True)
                     Dim FatoraDT As DataTable = Await ReadSavedInvoicePrintRowsAsync(printQuery, CurrentReadContext)
                     If IsFatoraFormUnavailableForPrint() Then Return
-                    If SilaStartupPerformanceSwitches.CashierPrintRecovery AndAlso FatoraDT Is Nothing Then Return
+                    If VelratoStartupPerformanceSwitches.CashierPrintRecovery AndAlso FatoraDT Is Nothing Then Return
 
                     If IsNothing(FatoraDT) OrElse FatoraDT.Rows.Count = 0 Then Return
                     FatoraRep.DataSource = FatoraDT
@@ -316,7 +316,7 @@ Partial Public Class FrmFatora
                                     Dim FatoraPayShraID As Integer = 0
                                     Dim FatoraPayDocumentType As Integer = 0
                                     ' The highest FatoraID wins when several rows match.
-                                    Dim ShraDT = SilaReadOnlyDataLoader.ExecuteDataTableWithConnection("SELECT FatoraPayShraID, FatoraDocumentType FROM TblFatora WHERE FatoraID=" & CurrentFatoraId & " AND DocumentType=" & CurrentReadContext.Journal.DocumentType & " AND Del<>1 ORDER BY FatoraID DESC", InvoiceMinimumRowHeight, CurrentReadContext.Journal.ConnectionString)
+                                    Dim ShraDT = VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection("SELECT FatoraPayShraID, FatoraDocumentType FROM TblFatora WHERE FatoraID=" & CurrentFatoraId & " AND DocumentType=" & CurrentReadContext.Journal.DocumentType & " AND Del<>1 ORDER BY FatoraID DESC", InvoiceMinimumRowHeight, CurrentReadContext.Journal.ConnectionString)
                                     If Not IsNothing(ShraDT) Then
                                         If ShraDT.Rows.Count > 0 Then
                                             FatoraPayShraID = OBJ.ToDec(ShraDT.Rows(0).Item("FatoraPayShraID"))
@@ -369,7 +369,7 @@ Partial Public Class FrmFatora
 
                             Dim FatoraID As Integer = 0
                             Dim FatoraDocumentType As Integer = 0
-                            Dim ShraDT As DataTable = SilaReadOnlyDataLoader.ExecuteDataTableWithConnection("SELECT FatoraID, DocumentType FROM TblFatora WHERE FatoraPayShraID=" & CurrentFatoraId & " AND FatoraDocumentType=" & CurrentReadContext.Journal.DocumentType & " AND Del<>1 ORDER BY FatoraID DESC", InvoiceMinimumRowHeight, CurrentReadContext.Journal.ConnectionString)
+                            Dim ShraDT As DataTable = VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection("SELECT FatoraID, DocumentType FROM TblFatora WHERE FatoraPayShraID=" & CurrentFatoraId & " AND FatoraDocumentType=" & CurrentReadContext.Journal.DocumentType & " AND Del<>1 ORDER BY FatoraID DESC", InvoiceMinimumRowHeight, CurrentReadContext.Journal.ConnectionString)
                             If Not IsNothing(ShraDT) Then
                                 If ShraDT.Rows.Count > 0 Then
                                     FatoraID = OBJ.ToDec(ShraDT.Rows(0).Item("FatoraID"))
@@ -551,7 +551,7 @@ Partial Public Class FrmFatora
                     Dim printQuery As String = BuildFatoraPrintQuery(AddedPrint, CurrentFatoraId, CurrentReadContext.Journal.DocumentType, printFilter, True)
                     Dim FatoraDT As DataTable = Await ReadSavedInvoicePrintRowsAsync(printQuery, CurrentReadContext)
                     If IsFatoraFormUnavailableForPrint() Then Return
-                    If SilaStartupPerformanceSwitches.CashierPrintRecovery AndAlso FatoraDT Is Nothing Then Return
+                    If VelratoStartupPerformanceSwitches.CashierPrintRecovery AndAlso FatoraDT Is Nothing Then Return
                     If IsNothing(FatoraDT) OrElse FatoraDT.Rows.Count = 0 Then Return
                     FatoraRep.DataSource = FatoraDT
                     Dim printSnapshot As FatoraPrintSnapshot = BuildFatoraPrintSnapshot(FatoraDT)
@@ -657,7 +657,7 @@ Partial Public Class FrmFatora
                                 If CurrentReadContext.BaseType = 15 Or CurrentReadContext.BaseType = 16 Then
                                     Dim FatoraPayShraID As Integer = 0
                                     Dim FatoraPayDocumentType As Integer = 0
-                                    Dim ShraDT = SilaReadOnlyDataLoader.ExecuteDataTableWithConnection("SELECT FatoraPayShraID, FatoraDocumentType FROM TblFatora WHERE FatoraID=" & CurrentFatoraId & " AND DocumentType=" & CurrentReadContext.Journal.DocumentType & " AND Del<>1 ORDER BY FatoraID DESC", InvoiceMinimumRowHeight, CurrentReadContext.Journal.ConnectionString)
+                                    Dim ShraDT = VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection("SELECT FatoraPayShraID, FatoraDocumentType FROM TblFatora WHERE FatoraID=" & CurrentFatoraId & " AND DocumentType=" & CurrentReadContext.Journal.DocumentType & " AND Del<>1 ORDER BY FatoraID DESC", InvoiceMinimumRowHeight, CurrentReadContext.Journal.ConnectionString)
                                     If Not IsNothing(ShraDT) Then
                                         If ShraDT.Rows.Count > 0 Then
                                             FatoraPayShraID = OBJ.ToDec(ShraDT.Rows(0).Item("FatoraPayShraID"))
@@ -699,7 +699,7 @@ Partial Public Class FrmFatora
                         If Sheet_StopFatoraHaraka AndAlso (CurrentReadContext.BaseType = 1 Or CurrentReadContext.BaseType = 4 Or CurrentReadContext.BaseType = 2 Or CurrentReadContext.BaseType = 3) Then
                             Dim FatoraID As Integer = 0
                             Dim FatoraDocumentType As Integer = 0
-                            Dim ShraDT As DataTable = SilaReadOnlyDataLoader.ExecuteDataTableWithConnection("SELECT FatoraID, DocumentType FROM TblFatora WHERE FatoraPayShraID=" & CurrentFatoraId & " AND FatoraDocumentType=" & CurrentReadContext.Journal.DocumentType & " AND Del<>1 ORDER BY FatoraID DESC", InvoiceMinimumRowHeight, CurrentReadContext.Journal.ConnectionString)
+                            Dim ShraDT As DataTable = VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection("SELECT FatoraID, DocumentType FROM TblFatora WHERE FatoraPayShraID=" & CurrentFatoraId & " AND FatoraDocumentType=" & CurrentReadContext.Journal.DocumentType & " AND Del<>1 ORDER BY FatoraID DESC", InvoiceMinimumRowHeight, CurrentReadContext.Journal.ConnectionString)
                             If Not IsNothing(ShraDT) Then
                                 If ShraDT.Rows.Count > 0 Then
                                     FatoraID = OBJ.ToDec(ShraDT.Rows(0).Item("FatoraID"))
@@ -851,7 +851,7 @@ Partial Public Class FrmFatora
                     ' A batch is created only when the recovery switch is on and this is POS,
                     ' restaurant or a retry. With a batch, printer failures are collected instead
                     ' of shown, and marking the invoice printed waits for the final check.
-                    If SilaStartupPerformanceSwitches.CashierPrintRecovery AndAlso (Sheet_Fatora_POS = 1 OrElse Sheet_Fatora_Resturant = 1 OrElse _cashierReceiptRetry) Then
+                    If VelratoStartupPerformanceSwitches.CashierPrintRecovery AndAlso (Sheet_Fatora_POS = 1 OrElse Sheet_Fatora_Resturant = 1 OrElse _cashierReceiptRetry) Then
                         cashierPrintBatch = New CashierPrintBatch()
                         cashierReadContext = CurrentReadContext
                     End If
@@ -1183,7 +1183,7 @@ Partial Public Class FrmFatora
                                         FrmSilaErrorDetails.ShowFailure("تعذر تجهيز الطباعة. راجع المستند وإعدادات الطابعة ثم أعد المحاولة.", prepareEx, "FrmFatora.PrintInvoiceSnapshotAsync", Me)
                                         Return
                                     Else
-                                        SilaFailureDiagnostics.Capture(prepareEx, "Invoice.CashierReceiptPrepare")
+                                        VelratoFailureDiagnostics.Capture(prepareEx, "Invoice.CashierReceiptPrepare")
                                         cashierPrintBatch.ReceiptAttempted = True
                                         cashierPrintBatch.ReceiptFailure = "لم يُطبع إيصال الكاشير. راجع الطابعة ثم اضغط طباعة لإعادته."
                                     End If
@@ -1430,7 +1430,7 @@ Partial Public Class FrmFatora
                                     FrmSilaErrorDetails.ShowFailure("تعذر تجهيز الطباعة. راجع المستند وإعدادات الطابعة ثم أعد المحاولة.", kitchenEx, "FrmFatora.PrintInvoiceSnapshotAsync", Me)
                                     Return
                                 End If
-                                SilaFailureDiagnostics.Capture(kitchenEx, "Invoice.KitchenBarPrepare")
+                                VelratoFailureDiagnostics.Capture(kitchenEx, "Invoice.KitchenBarPrepare")
                                 cashierPrintBatch.AddTicketFailure("طلبيات المطبخ والبار")
                             End Try
                         End If
@@ -1471,7 +1471,7 @@ Partial Public Class FrmFatora
 
         Catch ex As Exception When cashierPrintBatch IsNot Nothing
             Dim failedStage = If(cashierPrintBatch.ReceiptAttempted, "Invoice.KitchenBarPrepare", "Invoice.CashierReceiptPrepare")
-            SilaFailureDiagnostics.Capture(ex, failedStage)
+            VelratoFailureDiagnostics.Capture(ex, failedStage)
             If cashierPrintBatch.ReceiptAttempted Then
                 cashierPrintBatch.AddTicketFailure("مخرجات الفاتورة")
             Else
@@ -1480,7 +1480,7 @@ Partial Public Class FrmFatora
         Catch ex As Exception
             ' The invoice is already saved at this point, so only the print failed. The message is
             ' skipped if the form has closed.
-            SilaFailureDiagnostics.Capture(ex, "FrmFatora.PrintInvoiceSnapshotAsync")
+            VelratoFailureDiagnostics.Capture(ex, "FrmFatora.PrintInvoiceSnapshotAsync")
             If Not IsFatoraFormUnavailableForPrint() Then
                 XtraMessageBox.Show("تعذرت طباعة الفاتورة. الفاتورة محفوظة، واضغط طباعة لإعادة المحاولة.", "الطباعة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End If

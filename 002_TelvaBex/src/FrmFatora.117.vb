@@ -90,7 +90,7 @@ Partial Public Class FrmFatora
                         Throw New InvalidOperationException("تعذر تجهيز أسطر الفاتورة للطباعة المخصصة. أعد المحاولة، وإن تكرر فأرسل تفاصيل المشكلة للدعم.")
                     End If
 
-                    Dim printDetailsTable = VelratoRtlTablePrint.FromGridView(details)
+                    Dim printDetailsTable = SilaRtlTablePrint.FromGridView(details)
                     If printDetailsTable.Rows.Count = 0 Then
                         Throw New InvalidOperationException("تعذر تجهيز أسطر الفاتورة للطباعة المخصصة. أعد المحاولة، وإن تكرر فأرسل تفاصيل المشكلة للدعم.")
                     End If
@@ -100,7 +100,7 @@ Partial Public Class FrmFatora
                                                   colSum.Visible
 
                     Using printingSystem1 As New DevExpress.XtraPrinting.PrintingSystem()
-                        Using printableComponentLink1 As DevExpress.XtraPrinting.Link = VelratoRtlTablePrint.CreateLink(printingSystem1, printDetailsTable, AddressOf DetailsColumnWidth)
+                        Using printableComponentLink1 As DevExpress.XtraPrinting.Link = SilaRtlTablePrint.CreateLink(printingSystem1, printDetailsTable, AddressOf DetailsColumnWidth)
                             AddHandler printableComponentLink1.CreateMarginalFooterArea, AddressOf Link_CreateMarginalFooterArea
                             printableComponentLink1.Margins.Bottom = 90.0F
                             printableComponentLink1.Margins.Top = 5.0F

@@ -9,8 +9,8 @@ Partial Public Class FrmFatora
 #Disable Warning BC42104 ' لا يمكن أن تُرجع الدالة "غير متزامنة" قيمة قبل موضع العبارة "انتظر"، وسيتم فقدان قيمة الإرجاع
 #Disable Warning CA1416 ' للتحقق من التوافق عبر الأنظمة الأساسية
     Private Async Sub UnitName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles UnitName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ' The delete button reuses the Delete-key handling so the unit is cleared through one
             ' path; the click is marked beforehand.
             UnitName_KeyDown(sender, New KeyEventArgs(Keys.Delete))

@@ -29,7 +29,7 @@ Partial Public Class FrmFatora
 
     Private Async Sub UnitName_Click(ByVal sender As Object, ByVal e As EventArgs) Handles UnitName.Click
         ' A click on the delete button must not reopen the picker.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) OrElse UnitName.Properties.TextEditStyle = TextEditStyles.Standard Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) OrElse UnitName.Properties.TextEditStyle = TextEditStyles.Standard Then
             Exit Sub
         End If
 

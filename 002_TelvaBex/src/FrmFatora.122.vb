@@ -740,9 +740,9 @@ Partial Public Class FrmFatora
                         ' Values are captured into locals before Task.Run, so the background call
                         ' reads no controls. A missing last sale price falls back to the UnitSar
                         ' price.
-                        ItemLastSarShra = Await Task.Run(Function() SilaFatoraLastSalePrice.TryGetLastSaleUnitPrice(lastSaleConnectionString, CLng(lastSaleItemID), CLng(lastSaleTreeID), CLng(lastSaleCurrID), 0, 0))
+                        ItemLastSarShra = Await Task.Run(Function() VelratoFatoraLastSalePrice.TryGetLastSaleUnitPrice(lastSaleConnectionString, CLng(lastSaleItemID), CLng(lastSaleTreeID), CLng(lastSaleCurrID), 0, 0))
                     Else
-                        ItemLastSarShra = SilaFatoraLastSalePrice.TryGetLastSaleUnitPrice(lastSaleConnectionString, CLng(lastSaleItemID), CLng(lastSaleTreeID), CLng(lastSaleCurrID), 0, 0)
+                        ItemLastSarShra = VelratoFatoraLastSalePrice.TryGetLastSaleUnitPrice(lastSaleConnectionString, CLng(lastSaleItemID), CLng(lastSaleTreeID), CLng(lastSaleCurrID), 0, 0)
                     End If
                     If ItemLastSarShra.HasValue Then
                         CurrSar.Text = OBJ.ToDec(OBJ.ToDec(ItemLastSarShra.Value) * OBJ.ToDec(ProddRow("UnitKmia")), "n6")
@@ -1047,7 +1047,7 @@ Partial Public Class FrmFatora
 
             ' Any queued cashier command is rejected before the failure is recorded and shown.
             RejectDeferredCashierCommand()
-            SilaFailureDiagnostics.Capture(ex, "Invoice.Import", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "Invoice.Import", "", Nothing)
             If SmartImportRejectLine("تعذر إكمال تحديث بيانات الصنف. راجع البيانات ثم أعد المحاولة.") Then
                 ClearItemDetails(False)
                 Exit Function

@@ -33,7 +33,7 @@ Partial Public Class FrmFatora
                 Dim schemaReadyText As String = Await GetItemEntryValueAsync(True, SqlWhere & " AS SchemaReady", "SchemaReady")
                 SchemaReady = schemaReadyText
             Else
-                SchemaReady = SilaReadOnlyDataLoader.ExecuteScalar(SqlWhere, Me.InvoiceMinimumRowHeight)
+                SchemaReady = VelratoReadOnlyDataLoader.ExecuteScalar(SqlWhere, Me.InvoiceMinimumRowHeight)
             End If
             ' A failed probe is swallowed and falls through to the guarded DDL rather than
             ' aborting.
@@ -92,12 +92,12 @@ Partial Public Class FrmFatora
         ' Context and user identity are captured before any await, so CanWriteJournal checks
         ' against the state at the start even if the form changes meanwhile.
         Dim JournalContext = CaptureFatoraJournalContext()
-        Dim currentUserNumber = SilaWorkspaceAuthorizationService.CurrentUserNumber()
-        Dim currentPermissionId = SilaWorkspaceAuthorizationService.CurrentPermissionIdentity()
-        Dim currentScopeId = SilaWorkspaceAuthorizationService.CurrentScopeIdentity()
+        Dim currentUserNumber = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim currentPermissionId = VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity()
+        Dim currentScopeId = VelratoWorkspaceAuthorizationService.CurrentScopeIdentity()
         Dim CanWriteJournal As Func(Of Boolean) =
             Function()
-                Return SilaWorkspaceAuthorizationService.CanWriteHeaderJournal(
+                Return VelratoWorkspaceAuthorizationService.CanWriteHeaderJournal(
                     JournalContext,
                     currentUserNumber,
                     currentPermissionId,

@@ -75,7 +75,7 @@ Partial Public Class FrmFatora
             Dim ConnectionString As String = If(OBJ.SQLconn Is Nothing, "", OBJ.SQLconn.ConnectionString)
             ' The guard is captured before the dialog opens and checked after it closes, so
             ' nothing is entered unless it reports a selection.
-            Dim HasItemSelection As Func(Of Boolean) = SilaItemPickerEditorSupport.CaptureSelectionGuard(ItemName,
+            Dim HasItemSelection As Func(Of Boolean) = VelratoItemPickerEditorSupport.CaptureSelectionGuard(ItemName,
                             Function()
                                 Return ShowItemPicker(
                                         SearchType.Normal,

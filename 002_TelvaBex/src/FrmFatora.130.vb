@@ -25,7 +25,7 @@ Partial Public Class FrmFatora
 
     Private Async Function GetInvoiceDisplayTotalsAsync(ByVal sql As String) As Task(Of DataTable)
         ' Only the first result table is returned.
-        Return (Await SilaReadOnlyDataLoader.ExecuteInvoiceDisplayReadAsync({sql}, OBJ.SQLconn.ConnectionString, 0L, 0L).ConfigureAwait(False)).Tables(0)
+        Return (Await VelratoReadOnlyDataLoader.ExecuteInvoiceDisplayReadAsync({sql}, OBJ.SQLconn.ConnectionString, 0L, 0L).ConfigureAwait(False)).Tables(0)
     End Function
 
     Private Async Sub ItemShortcutPanel_ManageRequested() Handles ItemShortcutPanel.ManageRequested

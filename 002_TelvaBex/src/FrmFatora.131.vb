@@ -14,7 +14,7 @@ Partial Public Class FrmFatora
         Dim printBatch As CashierPrintBatch = Nothing
         Try
             ' BR-INV-06/07: Refuse while a seeded suspend row locks this invoice.
-            If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseSeededSuspend(Me, VelratoBranchHeader.Invoice,
+            If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseSeededSuspend(Me, SilaBranchHeader.Invoice,
                 OBJ.ToDec(FatoraID.Text), DocumentType_Sheet) Then Exit Sub
             ' The batch exists only when print recovery is on and the sheet is a restaurant one.
             ' Every use below checks it for Nothing.
@@ -203,17 +203,17 @@ Partial Public Class FrmFatora
                         Next
                         ' Printer decisions for all items are fetched in one call before the
                         ' loops, not once per row.
-                        Dim effectivePrinters = VelratoTalabyaPrintPlanner.FetchEffectivePrinterMap(OBJ.SQLconn, itemIds)
+                        Dim effectivePrinters = SilaTalabyaPrintPlanner.FetchEffectivePrinterMap(OBJ.SQLconn, itemIds)
 
                         For i = 0 To TempFatroaDT.Rows.Count - 1
                             ' Preserve the legacy kitchen-ticket behavior while sourcing
                             ' one effective printer decision from the database.
-                            printerName = VelratoTalabyaPrintPlanner.TalabyaPrinterOf(effectivePrinters, OBJ.ToDec(TempFatroaDT.Rows(i)("ItemID")))
+                            printerName = SilaTalabyaPrintPlanner.TalabyaPrinterOf(effectivePrinters, OBJ.ToDec(TempFatroaDT.Rows(i)("ItemID")))
 
                             ' The first row always records its printer in ClassID, so the check
                             ' below does not send a second notice to it. Each printer name gets
                             ' one notice.
-                            If i = 0 AndAlso VelratoTalabyaPrintPlanner.ShouldPrintTicket(printerName) Then
+                            If i = 0 AndAlso SilaTalabyaPrintPlanner.ShouldPrintTicket(printerName) Then
 
                                 Dim RptFatora As New RptMessage()
                                 RptFatora.DataSource = Nothing
@@ -230,7 +230,7 @@ Partial Public Class FrmFatora
 
                             End If
 
-                            If Not ClassID.Contains(printerName) AndAlso VelratoTalabyaPrintPlanner.ShouldPrintTicket(printerName) Then
+                            If Not ClassID.Contains(printerName) AndAlso SilaTalabyaPrintPlanner.ShouldPrintTicket(printerName) Then
 
 
                                 Dim RptFatora As New RptMessage()
@@ -250,9 +250,9 @@ Partial Public Class FrmFatora
                         ' Bar printers are tracked in ClassTicketID, separate from ClassID. A
                         ' printer that serves both kitchen and bar therefore gets both notices.
                         For i = 0 To TempFatroaDT.Rows.Count - 1
-                            ticketPrinterName = VelratoTalabyaPrintPlanner.BarPrinterOf(effectivePrinters, OBJ.ToDec(TempFatroaDT.Rows(i)("ItemID")))
+                            ticketPrinterName = SilaTalabyaPrintPlanner.BarPrinterOf(effectivePrinters, OBJ.ToDec(TempFatroaDT.Rows(i)("ItemID")))
 
-                            If i = 0 AndAlso VelratoTalabyaPrintPlanner.ShouldPrintTicket(ticketPrinterName) Then
+                            If i = 0 AndAlso SilaTalabyaPrintPlanner.ShouldPrintTicket(ticketPrinterName) Then
                                 Dim RptFatora As New RptMessage()
                                 ' Bar notices hide the order label, show the bar label and carry
                                 ' the collected-order title.
@@ -269,7 +269,7 @@ Partial Public Class FrmFatora
                                 ClassTicketID = ClassTicketID & " " & ticketPrinterName
                             End If
 
-                            If Not ClassTicketID.Contains(ticketPrinterName) AndAlso VelratoTalabyaPrintPlanner.ShouldPrintTicket(ticketPrinterName) Then
+                            If Not ClassTicketID.Contains(ticketPrinterName) AndAlso SilaTalabyaPrintPlanner.ShouldPrintTicket(ticketPrinterName) Then
 
                                 Dim RptFatora As New RptMessage()
                                 RptFatora.XrLabelTalabya.Visible = False

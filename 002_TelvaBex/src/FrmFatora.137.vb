@@ -112,7 +112,7 @@ Partial Public Class FrmFatora
                 ' counts non-waiting, non-deleted sheets of DocumentType 1 with FatoraType 2.
                 ' In-transit counts DocumentType 13 with FatoraType 3. ISNULL shows 0 for stores
                 ' with no such rows.
-                Dim dt As DataTable = Await SilaReadOnlyDataLoader.ExecuteDataTableAsync("
+                Dim dt As DataTable = Await VelratoReadOnlyDataLoader.ExecuteDataTableAsync("
 SELECT a.StoreID AS i,
        a.StoreID AS no,
        a.StoreName AS Col5,

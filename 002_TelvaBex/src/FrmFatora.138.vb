@@ -93,7 +93,7 @@ Partial Public Class FrmFatora
         Dim connectionString = OBJ.SQLconn.ConnectionString
         Dim sourceDocumentNumber = CLng(OBJ.ToDec(FatoraID.Text))
         Dim sourceDocumentType = CLng(DocumentType_Sheet)
-        Dim userNumber = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim userNumber = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         _itemCostReplayRunning = True
         Try
             Dim preview = Await RunWithValuationProgressAsync(

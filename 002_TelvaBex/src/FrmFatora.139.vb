@@ -156,8 +156,8 @@ Partial Public Class FrmFatora
 
     Private Async Sub FatoraPayShraName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles FatoraPayShraName.ButtonClick
         ' The delete button is handled as if the Delete key were pressed.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             FatoraPayShraName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
@@ -180,7 +180,7 @@ Partial Public Class FrmFatora
         Dim sdtSheet As DataTable = New DataTable
 
         If FormType_Number <> 0 Then
-            Dim GroupStrX = SilaBranchScope.BookCondition("BranchID")
+            Dim GroupStrX = VelratoBranchScope.BookCondition("BranchID")
 
             If OBJ.ToDec(User, Nothing) <> 0 Then
                 ' A non-zero user only sees books linked to their own group.
@@ -198,7 +198,7 @@ Partial Public Class FrmFatora
                 ' asking.
                 If datacount > 1 Then
                     Dim FrmSearch As New FrmSearch
-                    FrmSearch.Query = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5 FROM TblSheet WHERE Del<>1 AND DocumentType=" & PayShraType & GroupStrX & SilaInvoiceStartupCache.BookOrderBy("BranchID", "SheetID")
+                    FrmSearch.Query = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5 FROM TblSheet WHERE Del<>1 AND DocumentType=" & PayShraType & GroupStrX & VelratoInvoiceStartupCache.BookOrderBy("BranchID", "SheetID")
                     FrmSearch.GridView1.Columns.ColumnByName("colName").Caption = "اسـم الدفتر"
 
                     FrmSearch.Height = 400
@@ -253,7 +253,7 @@ Partial Public Class FrmFatora
         End If
 
         ' When batched copying is off, the details are copied directly without tracking.
-        If Not SilaStartupPerformanceSwitches.PermitCopyBatch Then
+        If Not VelratoStartupPerformanceSwitches.PermitCopyBatch Then
             GetFatoraDetails(FrmSearchFatoraPayShra.FatoraID, DocumentType_SheetX, PayShraName)
             Return
         End If

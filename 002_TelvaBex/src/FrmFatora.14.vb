@@ -152,7 +152,7 @@ Partial Public Class FrmFatora
             .ExpectedStamp = _salesReadStamp,
             .Authority = authority,
             .SuppressJournal = (Sheet_StopFatoraQaid = 1L),
-            .AllowSubPackSplit = SilaSlabSubPacks.CanSplit(),
+            .AllowSubPackSplit = VelratoSlabSubPacks.CanSplit(),
             .QaidNote = LblTitel.Text & " رقم: " & If(DocumentNo.Text.Trim() = "", FatoraID.Text, DocumentNo.Text)
         }
     End Sub

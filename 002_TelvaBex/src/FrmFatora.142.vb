@@ -85,7 +85,7 @@ Partial Public Class FrmFatora
             currentLease = StartBranchLease(invoice, CLng(OBJ.ToDec(DocumentType_Sheet, Nothing)))
             _openingBranchLease = currentLease
             Enabled = False
-            Dim leaseToken = VelratoCompanyLinkState.TokenFor(OBJ.SQLconn)
+            Dim leaseToken = SilaCompanyLinkState.TokenFor(OBJ.SQLconn)
             ' Acquire the document lease off the UI thread.
             Dim acquired = Await Task.Run(Function() currentLease.TryAcquire(leaseToken))
             ' The result is ignored if a newer lease replaced this one, or if the entry was

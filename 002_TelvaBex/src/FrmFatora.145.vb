@@ -39,7 +39,7 @@ Partial Public Class FrmFatora
 
             Dim storeStage As String = Nothing
             If VelratoStoreAvailability.IsAvailable Then
-                Dim storeRepository = VelratoStoreDesktop.Repository()
+                Dim storeRepository = SilaStoreDesktop.Repository()
                 Dim storageDocumentType = Me.DocumentType_Sheet
                 storeStage = Await Task.Run(Function() storeRepository.GetManagedFatoraOrderStageAsync(invoiceId, storageDocumentType))
                 If Me.IsDisposed OrElse Me.Disposing OrElse refreshVersion <> Me._orderPathRefreshVersion OrElse _

@@ -42,7 +42,7 @@ Partial Public Class FrmFatora
                 snap = Await Task.Run(Function() SilaOrderWorkflowEngine.Read(
                         connStr, sheet, doc, SilaOrderWorkflowEngine.OrderTypeOf(Me.OrderWfBookType)))
             Catch ex As Exception
-                SilaFailureDiagnostics.Capture(ex, "FrmFatora.ReadOrderWorkflowStrip", "", Nothing)
+                VelratoFailureDiagnostics.Capture(ex, "FrmFatora.ReadOrderWorkflowStrip", "", Nothing)
                 snap = SilaOrderStripSnapshot.Inactive()
                 ' A failed read is flagged only for a saved document. An unsaved one (doc 0)
                 ' just shows the inactive strip, with no failure state.
@@ -137,7 +137,7 @@ Partial Public Class FrmFatora
         End If
 
         Dim kindtype As SilaOrderBillBasis = SilaOrderBillBasis.Auto
-        Dim targetBook As Integer = SilaOrderDocumentFactory.TargetBookType(
+        Dim targetBook As Integer = VelratoOrderDocumentFactory.TargetBookType(
             _orderWfSnapshot.BookType, kind)
         Dim extraFulfil As Boolean = False
         ' Nothing left to receive, so another receipt would go beyond the order. Declining the
@@ -155,12 +155,12 @@ Partial Public Class FrmFatora
         Dim doc As Long = OrderWfDocument
         Dim actor = OrderWfActor
         ' Computed once so the book list and the creation use the same branch filter.
-        Dim branchScope As String = SilaBranchScope.BookCondition("BranchID")
+        Dim branchScope As String = VelratoBranchScope.BookCondition("BranchID")
 
         Try
             Me.UseWaitCursor = True
             Dim targets = Await Task.Run(
-                Function() SilaOrderDocumentFactory.OrderTargetBooks(
+                Function() VelratoOrderDocumentFactory.OrderTargetBooks(
                     connStr, targetBook,
                     TelvaBexModule.KULLANUCISIFIRNO, branchScope))
             ' Reset before any dialog so the message box or picker gets a normal cursor.
@@ -185,7 +185,7 @@ Partial Public Class FrmFatora
             End If
 
             Me.UseWaitCursor = True
-            Dim request = New SilaOrderCreateRequest With {
+            Dim request = New VelratoOrderCreateRequest With {
                 .SourceDocType = sheet,
                 .SourceFatoraID = doc,
                 .Kind = kind,
@@ -194,7 +194,7 @@ Partial Public Class FrmFatora
                 .BeyondRemaining = extraFulfil
             }
             Dim res As VelratoOrderCreateResult = Await Task.Run(
-                Function() SilaOrderDocumentFactory.CreateOrFetch(
+                Function() VelratoOrderDocumentFactory.CreateOrFetch(
                     connStr, OrderWfSheet, OrderWfDocument, request,
                     actor:=actor, branchScope:=branchScope))
             Me.UseWaitCursor = False

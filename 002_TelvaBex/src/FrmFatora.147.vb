@@ -15,7 +15,7 @@ Partial Public Class FrmFatora
         Dim ownerId As Long = CLng(OBJ.ToDec(User, Nothing))
         ' These are read before any Task.Run, so the background lambdas use only these locals.
         Dim connString = OBJ.SQLconn.ConnectionString
-        Dim branchScopeCondition = SilaBranchScope.BookCondition("BranchID")
+        Dim branchScopeCondition = VelratoBranchScope.BookCondition("BranchID")
         Dim currentBillingPolicy = VelratoOrderBillingPolicy.FromFulfilled
         Dim sourceDocType As Integer
         Dim currentLinkStopStockAccounting As Boolean
@@ -24,7 +24,7 @@ Partial Public Class FrmFatora
 
         Try
             Await Task.Run(Sub()
-                               Dim source = SilaOrderDocumentFactory.ReadSourceOrder(connString, ownerId, sourceType, sourceFatoraId)
+                               Dim source = VelratoOrderDocumentFactory.ReadSourceOrder(connString, ownerId, sourceType, sourceFatoraId)
                                sourceDocType = source.SourceDocType
                                currentBillingPolicy = source.BillingPolicy
                                currentLinkStopStockAccounting = source.LinkStopStockAccounting
@@ -35,7 +35,7 @@ Partial Public Class FrmFatora
             Return False
         End Try
         ' A source that is not an order type ends silently with False.
-        If Not SilaOrderWorkflowChain.IsOrderType(sourceDocType) Then Return False
+        If Not VelratoOrderWorkflowChain.IsOrderType(sourceDocType) Then Return False
 
         Dim basis = SilaOrderBillBasis.Auto
         If currentBillingPolicy = VelratoOrderBillingPolicy.Both Then
@@ -58,18 +58,18 @@ Partial Public Class FrmFatora
             End Using
         End If
 
-        targetDocType = SilaOrderDocumentFactory.TargetBookType(sourceDocType, SilaDocumentLinkKind.Bill)
+        targetDocType = VelratoOrderDocumentFactory.TargetBookType(sourceDocType, SilaDocumentLinkKind.Bill)
         ' This depends on the chosen basis, so it must run after the picker.
-        usesStopStock = SilaOrderDocumentFactory.BillBookNeedsStopStock(basis, currentBillingPolicy,
+        usesStopStock = VelratoOrderDocumentFactory.BillBookNeedsStopStock(basis, currentBillingPolicy,
                                                                         currentLinkStopStockAccounting)
 
         Try
             Cursor.Current = Cursors.WaitCursor
             Dim sources As SilaOrderBillSources = Nothing
             Dim targets = Await Task.Run(Function()
-                                             sources = SilaOrderDocumentFactory.ReadSourcesForBill(connString, sourceType, sourceFatoraId,
+                                             sources = VelratoOrderDocumentFactory.ReadSourcesForBill(connString, sourceType, sourceFatoraId,
                                                                                                    sourceDocType, usesStopStock)
-                                             Return SilaOrderDocumentFactory.DiscoverTargetBooks(targetDocType, branchScopeCondition)
+                                             Return VelratoOrderDocumentFactory.DiscoverTargetBooks(targetDocType, branchScopeCondition)
                                          End Function)
             Cursor.Current = Cursors.Default
             ' A Nothing result from ReadSourcesForBill does not stop here. Only a result with
@@ -98,14 +98,14 @@ Partial Public Class FrmFatora
             End If
 
             Cursor.Current = Cursors.WaitCursor
-            Dim request = New SilaOrderCreateRequest With {
+            Dim request = New VelratoOrderCreateRequest With {
                 .SourceDocType = sourceType,
                 .SourceFatoraID = sourceFatoraId,
                 .Kind = SilaDocumentLinkKind.Bill,
                 .Basis = basis,
                 .TargetSheetID = target.SheetID
             }
-            Dim result = Await Task.Run(Function() SilaOrderDocumentFactory.CreateDocument(request))
+            Dim result = Await Task.Run(Function() VelratoOrderDocumentFactory.CreateDocument(request))
             Cursor.Current = Cursors.Default
             If result.Created Then
                 OpenOrderWorkflowDocument(owner, target.BookType, target.SheetName,
@@ -122,7 +122,7 @@ Partial Public Class FrmFatora
                 ' instead of the pricing dialog.
                 If pricingKey <> String.Empty AndAlso SilaOrderWorkflowHost.CanExecute(pricingKey) Then
                     Using pricing As New FrmOrderPricing(sourceType, sourceFatoraId)
-                        SilaFormPlacement.CenterOnOwner(pricing, TryCast(owner, Form), False)
+                        VelratoFormPlacement.CenterOnOwner(pricing, TryCast(owner, Form), False)
                         If pricing.ShowDialog(owner) = DialogResult.OK AndAlso pricing.Priced Then
                             Return Await OrderWfCreateInvoiceAsync(owner, sourceType, sourceFatoraId, False)
                         End If
@@ -175,7 +175,7 @@ Partial Public Class FrmFatora
         End If
 
         Dim frm = New FrmGarmetraAmal() With {.SelectedGarmetraAmal = workOrderId}
-        SilaFormPlacement.CenterOnOwner(frm, Me, False)
+        VelratoFormPlacement.CenterOnOwner(frm, Me, False)
         frm.ShowDialog(Me)
         ' The form is disposed after the modal dialog closes. The refresh is queued whatever
         ' happened in the work order.
@@ -209,7 +209,7 @@ Partial Public Class FrmFatora
                                link = SilaDocumentLink.ReadLinkInfo(sheetName, documentId)
                                Dim documentCanAccept = SilaOrderWorkflowHost.CanExecute(
                                    SilaOrderWorkflowHost.PermissionKey(2, "varianceaccept"))
-                               evaluation = SilaPurchaseMatchService.EvaluateOnApprove(
+                               evaluation = VelratoPurchaseMatchService.EvaluateOnApprove(
                                    link, isPurchase, documentCanAccept, screenLines)
                                ' When the evaluation is Nothing, both flags stay False.
                                If evaluation IsNot Nothing Then
@@ -242,9 +242,9 @@ Partial Public Class FrmFatora
                             If(hasExceed, FrmPurchaseVarianceAccept.Mode.Override,
                                FrmPurchaseVarianceAccept.Mode.Hold))
         Using acceptForm = New FrmPurchaseVarianceAccept(
-                SilaPurchaseMatchService.VarianceLines(evaluation), evaluation.TolerancePercent, acceptMode,
+                VelratoPurchaseMatchService.VarianceLines(evaluation), evaluation.TolerancePercent, acceptMode,
                 planCanRaiseReceived)
-            SilaFormPlacement.CenterOnOwner(acceptForm, Me, False)
+            VelratoFormPlacement.CenterOnOwner(acceptForm, Me, False)
             ' Closing the variance dialog without OK cancels the approval and refreshes the
             ' strip.
             If acceptForm.ShowDialog(Me) <> DialogResult.OK Then
@@ -253,7 +253,7 @@ Partial Public Class FrmFatora
             End If
             ' The decision uses the permission checked here on the UI thread, not the one read
             ' inside the background evaluation.
-            Select Case SilaPurchaseMatchService.Decide(evaluation, acceptForm.Reason, canAcceptVariance)
+            Select Case VelratoPurchaseMatchService.Decide(evaluation, acceptForm.Reason, canAcceptVariance)
                 Case VelratoPurchaseVarianceDecision.Accept
                     _orderWfVarianceReason = acceptForm.Reason
                     Return OrderWfApproveGate.Proceed

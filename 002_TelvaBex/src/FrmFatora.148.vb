@@ -93,7 +93,7 @@ Partial Public Class FrmFatora
         Catch ex As Exception
             ' This is an Async Sub, so errors are reported here rather than rethrown to the
             ' caller.
-            SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmFatora.OrderWorkflowSync", ex.Message)
+            VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmFatora.OrderWorkflowSync", ex.Message)
         End Try
         QueueOrderWorkflowRefresh()
     End Sub

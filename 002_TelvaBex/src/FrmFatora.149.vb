@@ -107,7 +107,7 @@ Partial Public Class FrmFatora
                 If rowError <> "" Then
                     ' A failed line is cleared and skipped. It does not stop the remaining lines.
                     Me.ClearItemDetails(False)
-                    result.RowResults.Add(New VelratoImportRowResult() With {.ClientKey = line.ClientKey, .Status = VelratoImportRowStatus.Failed, .Message = rowError})
+                    result.RowResults.Add(New SilaImportRowResult() With {.ClientKey = line.ClientKey, .Status = SilaImportRowStatus.Failed, .Message = rowError})
                     failedCount += 1
                     Continue For
                 End If
@@ -128,7 +128,7 @@ Partial Public Class FrmFatora
                 Dim rowWarning As String = String.Join(" | ", _smartImportBatch.Warnings)
                 If rowWarning <> "" Then warningRowsCount += 1
 
-                result.RowResults.Add(New VelratoImportRowResult() With {.ClientKey = line.ClientKey, .Status = VelratoImportRowStatus.Saved, .EntityID = line.ItemID, .Message = String.Join(" | ", {serialError, rowWarning}.Where(Function(t) t <> ""))})
+                result.RowResults.Add(New SilaImportRowResult() With {.ClientKey = line.ClientKey, .Status = SilaImportRowStatus.Saved, .EntityID = line.ItemID, .Message = String.Join(" | ", {serialError, rowWarning}.Where(Function(t) t <> ""))})
             Next
 
             result.SavedCount = savedCount

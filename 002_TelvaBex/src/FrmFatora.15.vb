@@ -196,7 +196,7 @@ Partial Public Class FrmFatora
         Get
             ' The key is per connection, user and sheet type, so each book keeps its own fold
             ' state.
-            Return SilaInvoiceSidePanelPreferences.CreateKey(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(User, Nothing)), DocumentType_Sheet)
+            Return VelratoInvoiceSidePanelPreferences.CreateKey(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(User, Nothing)), DocumentType_Sheet)
         End Get
     End Property
 
@@ -213,8 +213,8 @@ Partial Public Class FrmFatora
             Return
         End If
         _entryPlacementActive = True
-        SilaWorkspaceThemeHelper.ApplySemanticBackground(ItemBarcode,
-            SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor, SilaWorkspaceThemeHelper.SuccessColor, 0.06F))
+        VelratoWorkspaceThemeHelper.ApplySemanticBackground(ItemBarcode,
+            VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, VelratoWorkspaceThemeHelper.SuccessColor, 0.06F))
         AddHandler ItemBarcode.Properties.CustomDisplayText, AddressOf ItemBarcode_CustomDisplayTextForBar
         ' Syncing before the handlers are added keeps this first assignment from echoing back.
         BarEntryRepeatItem.Checked = ChSkipAddKmia.Checked
@@ -244,7 +244,7 @@ Partial Public Class FrmFatora
             ' With no injected reader, the preference store is used. With only a reader, a False
             ' result means "no saved value", so a non-POS sheet stays folded.
             If SidePanelFoldReader Is Nothing Then
-                hasSavedFold = SilaInvoiceSidePanelPreferences.TryReadFold(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(User, Nothing)),
+                hasSavedFold = VelratoInvoiceSidePanelPreferences.TryReadFold(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(User, Nothing)),
                     DocumentType_Sheet, key, saved)
             ElseIf SidePanelFoldHasReader IsNot Nothing Then
                 hasSavedFold = SidePanelFoldHasReader(key)
@@ -463,25 +463,25 @@ Partial Public Class FrmFatora
 
     Private Sub ShowEntryTipOnce()
         Try
-            Dim key = SilaInvoiceSidePanelPreferences.CreateTipKey(OBJ.SQLconn.ConnectionString,
+            Dim key = VelratoInvoiceSidePanelPreferences.CreateTipKey(OBJ.SQLconn.ConnectionString,
                                                                    CLng(OBJ.ToDec(User, Nothing)))
             ' The seen flag is per connection and user, not per sheet.
             If If(EntryTipSeenReader Is Nothing,
-                  SilaInvoiceSidePanelPreferences.Read(key),
+                  VelratoInvoiceSidePanelPreferences.Read(key),
                   EntryTipSeenReader(key)) Then
                 Return
             End If
             EntryTipPanel.Visible = True
-            Dim tipColor = SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor,
+            Dim tipColor = VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor,
                 DevExpress.LookAndFeel.DXSkinColors.FillColors.Primary, 0.14F)
             EntryTipPanel.Appearance.BackColor = tipColor
             EntryTipPanel.Appearance.Options.UseBackColor = True
-            EntryTipLabel.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetTextColor(tipColor)
+            EntryTipLabel.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetTextColor(tipColor)
             EntryTipLabel.Appearance.Options.UseForeColor = True
             ' The hint is marked seen as soon as it is shown, so it appears only once even if the
             ' form closes early.
             If EntryTipSeenWriter Is Nothing Then
-                SilaInvoiceSidePanelPreferences.Write(key, True)
+                VelratoInvoiceSidePanelPreferences.Write(key, True)
             Else
                 EntryTipSeenWriter(key, True)
             End If

@@ -71,7 +71,7 @@ Partial Public Class FrmFatora
             If Not SilaPermissionEvaluator.CanExecuteDocument(CLng(Me.FormType_Number), "Print", False) Then Throw New UnauthorizedAccessException("تغيرت صلاحية طباعة الفاتورة.")
             If headerTable Is Nothing OrElse headerTable.Rows.Count <> 1 Then Throw New InvalidOperationException("تعذر قراءة رأس فاتورة الرخام.")
             Dim headerRow As DataRow = headerTable.Rows(0)
-            Dim reportHeader As New SilaMarbleReportHeader() With {
+            Dim reportHeader As New VelratoMarbleReportHeader() With {
                 .InvoiceNumber = GetPrintText(headerRow, "InvoiceNumber", ""),
                 .InvoiceDate = GetPrintDateText(headerRow, "InvoiceDate", CStr(dateFormat)),
                 .CustomerName = GetPrintText(headerRow, "CustomerName", ""),
@@ -80,7 +80,7 @@ Partial Public Class FrmFatora
                 .UserName = userCaption
             }
             If Not companyTable Is Nothing AndAlso companyTable.Rows.Count > 0 Then
-                SilaMarbleReportBrand.ApplyCompanyInfo(reportHeader, companyTable.Rows(0))
+                VelratoMarbleReportBrand.ApplyCompanyInfo(reportHeader, companyTable.Rows(0))
             End If
             Dim numberSnapshot As VelratoNumberFormat.Snapshot = VelratoNumberFormat.Capture(connectionString)
             Using report As New RptMarbleWorkOrderSketch()

@@ -879,14 +879,14 @@ Partial Public Class FrmFatora
                    vas = vaz.DocumentType_Sheet AndAlso
                    vat = CType(OBJ.ToDec(vaz.CurrID.Text, Nothing), Long) AndAlso
                    vau = CType(OBJ.ToDec(vaz.CurrSarf.Text, Nothing), Decimal) AndAlso
-                   vav = SilaWorkspaceAuthorizationService.CurrentUserNumber() AndAlso
-                   String.Equals(vaw, SilaWorkspaceAuthorizationService.CurrentScopeIdentity(), StringComparison.Ordinal)
+                   vav = VelratoWorkspaceAuthorizationService.CurrentUserNumber() AndAlso
+                   String.Equals(vaw, VelratoWorkspaceAuthorizationService.CurrentScopeIdentity(), StringComparison.Ordinal)
         End Function
 
         Friend Function vbb() As DataTable
             ' Parameterized on invoice and sheet. The LEFT JOIN keeps the invoice row when its
             ' currency is missing; CurrName is then DBNull. An unknown invoice gives zero rows.
-            Return SilaReadOnlyDataLoader.ExecuteDataTableWithConnection(
+            Return VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection(
                     "SELECT f.CurrID,f.CurrSarf,c.CurrName FROM dbo.TblFatora f " &
                     "LEFT JOIN dbo.TblCurrency c ON c.CurrID=f.CurrID " &
                     "WHERE f.FatoraID=@invoice AND f.DocumentType=@sheet",
@@ -919,7 +919,7 @@ Partial Public Class FrmFatora
         Public vbh As FrmFatora
 
         Friend Sub vbi()
-            SilaBranchBookNotice.ShowOnce(vbh, vbf, vbg, vbh.SaveStatus, Nothing)
+            VelratoBranchBookNotice.ShowOnce(vbh, vbf, vbg, vbh.SaveStatus, Nothing)
         End Sub
 
     End Class
@@ -1000,7 +1000,7 @@ Partial Public Class FrmFatora
         Friend Function vbz() As DataTable
             ' vbu runs before the branch info is read.
             vbu.Invoke()
-            Return SilaBranchInfoProvider.ReadInfoCaptured(vbv, vbw)
+            Return VelratoBranchInfoProvider.ReadInfoCaptured(vbv, vbw)
         End Function
 
     End Class

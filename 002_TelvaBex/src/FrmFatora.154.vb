@@ -1082,7 +1082,7 @@ Partial Public Class FrmFatora
                 Else
                     ' Before commit, the failure is recorded and turned into the refusal text kept
                     ' in vno.
-                    SilaFailureDiagnostics.Capture(
+                    VelratoFailureDiagnostics.Capture(
                             failure, "FrmFatora.SaveTblQaid_FireAndForget", "", Nothing)
                     ' vno is also the text the Finally extends with the suspension outcome. It
                     ' must be set before the Finally runs.

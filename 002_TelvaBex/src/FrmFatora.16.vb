@@ -78,7 +78,7 @@ Partial Public Class FrmFatora
                 ' When SidePanelFoldWriter is set, it receives the choice instead of the database
                 ' write.
                 If SidePanelFoldWriter Is Nothing Then
-                    SilaInvoiceSidePanelPreferences.WriteFold(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(TelvaBexModule.User, Nothing)), CLng(DocumentType_Sheet), ctx, folded)
+                    VelratoInvoiceSidePanelPreferences.WriteFold(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(TelvaBexModule.User, Nothing)), CLng(DocumentType_Sheet), ctx, folded)
                 Else
                     SidePanelFoldWriter.Invoke(ctx, folded)
                 End If
@@ -109,7 +109,7 @@ Partial Public Class FrmFatora
     ' hot-tracking default), so it tracks the same blend yet tints on hover;
     ' BtnSidePanelRail_Paint draws it rotated along the rail.
     Friend Function RailCaptionColor() As Color
-        Return SilaWorkspaceThemeHelper.GetTextColor(If(_railHot, SilaWorkspaceThemeHelper.HotTrackedColor, SilaWorkspaceThemeHelper.GetSurfaceColor(BtnSidePanelRail)))
+        Return VelratoWorkspaceThemeHelper.GetTextColor(If(_railHot, VelratoWorkspaceThemeHelper.HotTrackedColor, VelratoWorkspaceThemeHelper.GetSurfaceColor(BtnSidePanelRail)))
     End Function
     Private Sub BtnSidePanelRail_HotOn(sender As Object, e As EventArgs) Handles BtnSidePanelRail.MouseEnter
         _railHot = True
@@ -253,7 +253,7 @@ Partial Public Class FrmFatora
         ' The InBar mode is decided once, at setup, from Sheet_Fatora_POS. Later changes to that
         ' value do not switch modes.
         _entryItemInBar = (Sheet_Fatora_POS = 1)
-        _entryRowTint = SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor, SilaWorkspaceThemeHelper.SuccessColor, 0.06F)
+        _entryRowTint = VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, VelratoWorkspaceThemeHelper.SuccessColor, 0.06F)
         If _entryItemInBar Then
             ' These two handlers exist only in InBar mode. In that mode ItemID.TextChanged drives
             ' both EntryPosItemID_TextChanged and EntryItem_ItemIDChanged.
@@ -266,7 +266,7 @@ Partial Public Class FrmFatora
                 If Not ReferenceEquals(pair.Key, BtnSaveItem) Then
                     Dim edit As BaseEdit = TryCast(pair.Key, BaseEdit)
                     If edit IsNot Nothing Then
-                        SilaWorkspaceThemeHelper.ApplySemanticBackground(edit, _entryRowTint)
+                        VelratoWorkspaceThemeHelper.ApplySemanticBackground(edit, _entryRowTint)
                         ' In InBar mode the item box keeps its own font. Every other editor takes
                         ' the grid's row font so the strip matches the rows above it.
                         If Not _entryItemInBar OrElse Not ReferenceEquals(edit, ItemBarcode) Then
@@ -532,7 +532,7 @@ Partial Public Class FrmFatora
                     ApplyEntryRowState()
                     PlaceEntryRow()
                 Catch ex As Exception
-                    SilaFailureDiagnostics.Capture(ex, "FrmFatora.EntryRowGridLoading", "", Nothing)
+                    VelratoFailureDiagnostics.Capture(ex, "FrmFatora.EntryRowGridLoading", "", Nothing)
                 End Try
             End If
         End If

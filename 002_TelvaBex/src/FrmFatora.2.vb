@@ -101,7 +101,7 @@ Partial Public Class FrmFatora
         ' The operation rename runs only for a saved invoice, outside manufacturing batch mode, on
         ' a service line, and when the marble schema exists.
         If invoice > 0 AndAlso Not IsManufacturingBatchUiActive AndAlso IsMarbleServiceLine(lineID) AndAlso
-           VelratoMarbleRuntime.SchemaAvailable(OBJ.SQLconn.ConnectionString) Then
+           SilaMarbleRuntime.SchemaAvailable(OBJ.SQLconn.ConnectionString) Then
             Dim serviceSql As String = "UPDATE dbo.TblMarbleOperation SET ServiceName=" & InvoiceCellSqlText(newName) &
                                        " WHERE FatoraID=" & invoice.ToString(CultureInfo.InvariantCulture) &
                                        " AND DocumentType=" & sheet.ToString(CultureInfo.InvariantCulture) &
@@ -202,12 +202,12 @@ Partial Public Class FrmFatora
     ''' استثناء أي سطر من التجميع إذا كان له تفاصيل رخام.
     ''' </summary>
     Private Function MarbleMergeExclusion(ByVal aliasName As String) As String
-        If Not HasSavedMarbleDetails() AndAlso Not VelratoMarbleRuntime.IsEnabled(OBJ.SQLconn.ConnectionString) Then
+        If Not HasSavedMarbleDetails() AndAlso Not SilaMarbleRuntime.IsEnabled(OBJ.SQLconn.ConnectionString) Then
             Return String.Empty
         End If
         ' Without the marble schema the column does not exist, so no clause is added even when the
         ' document is flagged.
-        If Not VelratoMarbleRuntime.SchemaAvailable(OBJ.SQLconn.ConnectionString) Then
+        If Not SilaMarbleRuntime.SchemaAvailable(OBJ.SQLconn.ConnectionString) Then
             Return String.Empty
         End If
         ' The clause starts and ends with a space so it can be appended to a WHERE clause, and the
@@ -218,7 +218,7 @@ Partial Public Class FrmFatora
     Private Function MarbleRatioExclusion() As String
         If Not HasSavedMarbleDetails() Then Return String.Empty
         Dim guard As String = String.Empty
-        If VelratoMarbleRuntime.SchemaAvailable(OBJ.SQLconn.ConnectionString) Then
+        If SilaMarbleRuntime.SchemaAvailable(OBJ.SQLconn.ConnectionString) Then
             guard = " AND NOT EXISTS(SELECT 1 FROM dbo.TblMarbleGroup mg " & _
                     "WHERE mg.MaterialLineID=h.IDNumber AND mg.FatoraID=h.FatoraID " & _
                     "AND mg.DocumentType=h.DocumentType AND mg.Del=0)"
@@ -232,7 +232,7 @@ Partial Public Class FrmFatora
     Private Sub UpdateMarbleMenuState()
         ' Only document types 1, 3, 5 and 17 can carry marble sale lines.
         Dim canSaleLine = FormType_Number = 1 OrElse FormType_Number = 3 OrElse FormType_Number = 5 OrElse FormType_Number = 17
-        Dim marbleVisible = canSaleLine AndAlso VelratoMarbleRuntime.IsEnabled(OBJ.SQLconn.ConnectionString)
+        Dim marbleVisible = canSaleLine AndAlso SilaMarbleRuntime.IsEnabled(OBJ.SQLconn.ConnectionString)
         BarMarbleDimensions.Visibility = If(marbleVisible, DevExpress.XtraBars.BarItemVisibility.Always, DevExpress.XtraBars.BarItemVisibility.Never)
         ' The dimensions editor stays disabled during the initial load, while an item entry is
         ' pending, or without Edit permission.
@@ -240,8 +240,8 @@ Partial Public Class FrmFatora
                                       VelratoPermissionEvaluator.CanExecuteDocument(FormType_Number, "Edit", False)
         Dim marblePrintable = canSaleLine AndAlso HasSavedMarbleDetails() AndAlso
                               VelratoPermissionEvaluator.CanExecuteDocument(FormType_Number, "Print", False)
-        Dim wagesVisible = marblePrintable AndAlso VelratoMarbleRuntime.CanViewWages()
-        Dim salePricesVisible = marblePrintable AndAlso VelratoMarbleRuntime.CanViewSalePrices()
+        Dim wagesVisible = marblePrintable AndAlso SilaMarbleRuntime.CanViewWages()
+        Dim salePricesVisible = marblePrintable AndAlso SilaMarbleRuntime.CanViewSalePrices()
         BarMarblePrint.Visibility = If(marblePrintable, DevExpress.XtraBars.BarItemVisibility.Always, DevExpress.XtraBars.BarItemVisibility.Never)
         BarMarblePrintCustomer.Visibility = If(salePricesVisible, DevExpress.XtraBars.BarItemVisibility.Always, DevExpress.XtraBars.BarItemVisibility.Never)
         BarMarblePrintSketch.Visibility = If(marblePrintable, DevExpress.XtraBars.BarItemVisibility.Always, DevExpress.XtraBars.BarItemVisibility.Never)
@@ -288,7 +288,7 @@ Partial Public Class FrmFatora
         End If
         ' Waste postings apply only to document types 1 and 3 and only while waste is active for
         ' this connection.
-        If Not rawSalePriceEntry OrElse Not VelratoMarbleRuntime.WasteActive(connection) Then Return factoryAction
+        If Not rawSalePriceEntry OrElse Not SilaMarbleRuntime.WasteActive(connection) Then Return factoryAction
         ' Document type 3 always counts as having a waste decision. Other types need a live grid
         ' row with a waste percent above zero, or no grid table at all.
         Dim decisionPresent = FormType_Number = 3

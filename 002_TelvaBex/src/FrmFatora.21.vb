@@ -242,7 +242,7 @@ Partial Public Class FrmFatora
             _totalsFailed = True
             _totalsBusy = False
             Try
-                SilaFailureDiagnostics.Capture(ex, "FrmFatora.ArrangeTotals", "", Nothing)
+                VelratoFailureDiagnostics.Capture(ex, "FrmFatora.ArrangeTotals", "", Nothing)
             Catch
             End Try
         End Try

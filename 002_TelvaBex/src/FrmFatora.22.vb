@@ -145,7 +145,7 @@ Partial Public Class FrmFatora
             AddHandler Me.Disposed, Sub() RemoveHandler VelratoScreenLayoutService.LayoutRestored, AddressOf ItemCount_LayoutRestored
             SyncItemCountSummary()
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "FrmFatora.InstallItemCountSummary", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "FrmFatora.InstallItemCountSummary", "", Nothing)
         End Try
     End Sub
     Private Sub ItemCount_ColumnChanged(ByVal sender As Object, ByVal e As EventArgs)
@@ -194,7 +194,7 @@ Partial Public Class FrmFatora
     ' هل يحق تشغيل مسار الترحيل الخلفي الآمن (اعتماد + طباعة بلا حجب) الآن.
     Private Function ApproveNoWaitEligible(Optional ByVal printAlwaysRequested As Boolean = False) As Boolean
         ' Each False here leaves the approval on the ordinary blocking path.
-        If Not SilaPostingPerformanceSwitches.ApproveNoWait Then Return False
+        If Not VelratoPostingPerformanceSwitches.ApproveNoWait Then Return False
         If OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing OrElse
            String.IsNullOrWhiteSpace(OBJ.SQLconn.ConnectionString) Then Return False
         If Not UsesAtomicSalesPosting Then Return False
@@ -204,8 +204,8 @@ Partial Public Class FrmFatora
         Dim connectionString As String = OBJ.SQLconn.ConnectionString
         ' آخر ترحيلات ناجحة بعد تصفير الطابور فقط: تُحرس بمهلة احترازية؛ عند تجاوزها يجري الترحيل تقليديًا
         ' ليُرصد خطأ الطباعة أو يُمسح الكاش الحارس عند مقيس متروك قبل تحذير تمادٍ خفيف.
-        If SilaInvoiceApprovalLedger.PendingCount(connectionString) >= 3 Then Return False
-        If SilaInvoiceApprovalLedger.HasUnacknowledgedFailure(connectionString) Then Return False
+        If VelratoInvoiceApprovalLedger.PendingCount(connectionString) >= 3 Then Return False
+        If VelratoInvoiceApprovalLedger.HasUnacknowledgedFailure(connectionString) Then Return False
         ' عند الطباعة بعد الاعتماد مع «الحفظ و تحميل جديد» يُترك الترحيل تقليدياً.
         If (printAlwaysRequested OrElse Sheet_PrintAfterSave = 1) AndAlso Sheet_NewAfterSave = 1 Then Return False
         ' حارس المفاتيح على مستوى الشبكة: عملية بحجز مفتاح صارم مشترك تبقى تقليدية لئلا يُخالف الترحيل الخلفي أمرًا صارمًا (MST-01).
@@ -223,10 +223,10 @@ Partial Public Class FrmFatora
         ' run before ApproveNoWaitEligible, which reads the ledger.
         If atomicInvoiceId <= 0 OrElse pendingTask Is Nothing OrElse pendingTask.IsCompleted Then Return False
         If Not ApproveNoWaitEligible(printRequested) Then Return False
-        Dim entry As SilaInvoiceApprovalEntry = SilaInvoiceApprovalLedger.Register(
+        Dim entry As SilaInvoiceApprovalEntry = VelratoInvoiceApprovalLedger.Register(
             OBJ.SQLconn.ConnectionString, atomicInvoiceId, atomicSheet, CLng(FormType_Number),
             If(DocumentNo.Text.Trim = "", FatoraID.Text, DocumentNo.Text),
-            LblTitel.Text, SilaWorkspaceAuthorizationService.CurrentUserNumber(), pendingTask, printRequested)
+            LblTitel.Text, VelratoWorkspaceAuthorizationService.CurrentUserNumber(), pendingTask, printRequested)
         If entry Is Nothing Then Return False
         If _approveNoWaitUiScheduler Is Nothing Then
             ' Captured from the calling thread on first use, so this must first run on the UI
@@ -291,7 +291,7 @@ Partial Public Class FrmFatora
                 End Using
             End Using
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "FrmFatora.ClearLedgeredInvoiceBusy", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "FrmFatora.ClearLedgeredInvoiceBusy", "", Nothing)
         End Try
     End Sub
 
@@ -308,7 +308,7 @@ Partial Public Class FrmFatora
         End SyncLock
         ' The UI context, server and database are read before Task.Run. The scan itself runs on
         ' the thread pool.
-        Dim ui As SynchronizationContext = SilaInvoiceApprovalLedger.UiContext
+        Dim ui As SynchronizationContext = VelratoInvoiceApprovalLedger.UiContext
         Dim builder As New SqlClient.SqlConnectionStringBuilder(connectionString)
         Dim server As String = Convert.ToString(builder.DataSource, Globalization.CultureInfo.InvariantCulture)
         Dim database As String = Convert.ToString(builder.InitialCatalog, Globalization.CultureInfo.InvariantCulture)
@@ -318,7 +318,7 @@ Partial Public Class FrmFatora
     Private Sub ScanApprovalLeftovers(ByVal ui As SynchronizationContext, ByVal server As String,
                                       ByVal database As String, ByVal source As String)
         Try
-            Dim leftovers As IList(Of SilaInvoiceApprovalLeftover) = SilaInvoiceApprovalLedger.ReadLeftovers(server, database)
+            Dim leftovers As IList(Of SilaInvoiceApprovalLeftover) = VelratoInvoiceApprovalLedger.ReadLeftovers(server, database)
             If leftovers.Count = 0 Then Return
             ' One query covers all leftovers. Each leftover adds an OR'd pair bound as parameters
             ' @iN and @sN.
@@ -354,7 +354,7 @@ Partial Public Class FrmFatora
                             If Not (rows.Length > 0 AndAlso
                                Convert.ToDecimal(rows(0)("DocumentWait"), Globalization.CultureInfo.InvariantCulture) = 1D) Then
                                 ' ترحيل ناجح لم يُنظف غيابيًا في حلقته: يُستكمل التنظيف؛ لا تأكيد محتمل له لئلا يختلط بترحيل حي مماثل
-                                SilaInvoiceApprovalLedger.DeleteLeftoverTrace(item.TracePath)
+                                VelratoInvoiceApprovalLedger.DeleteLeftoverTrace(item.TracePath)
                             Else
                                 scan.Add(item)
                             End If
@@ -368,7 +368,7 @@ Partial Public Class FrmFatora
             ui.Post(Sub() DeliverApprovalLeftoverSummary(scan), Nothing)
         Catch ex As Exception
             ' Every failure is captured here, so the background task never throws.
-            SilaFailureDiagnostics.Capture(ex, "FrmFatora.ScanApprovalLeftovers", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "FrmFatora.ScanApprovalLeftovers", "", Nothing)
         End Try
     End Sub
 
@@ -462,7 +462,7 @@ Partial Public Class FrmFatora
     End Function
     Private Sub EnsureItemPickerEditors()
         ' Both callbacks act only while the search button is enabled and CanUseItemPicker holds.
-        SilaItemPickerEditorSupport.Attach(ItemName,
+        VelratoItemPickerEditorSupport.Attach(ItemName,
             Sub()
                 If BtnSearchItem.Enabled AndAlso CanUseItemPicker() Then
                     BtnSearchItemButton_Click(BtnSearchItem, EventArgs.Empty)
@@ -471,7 +471,7 @@ Partial Public Class FrmFatora
             Sub()
                 If BtnSearchItem.Enabled AndAlso CanUseItemPicker() Then ClearItemDetails(False)
             End Sub)
-        SilaItemPickerEditorSupport.Attach(EntajItemName,
+        VelratoItemPickerEditorSupport.Attach(EntajItemName,
             Sub()
                 If BtnEntajSearchItem.Enabled AndAlso CanUseItemPicker() Then
                     BtnEntajSearchItem_Click(BtnEntajSearchItem, EventArgs.Empty)
@@ -539,7 +539,7 @@ Partial Public Class FrmFatora
         Return SilaPermissionEvaluator.CanExecuteLegacyField(If(isPayOrCollect, "CanFatoraPayDon", "CanFatoraShraDon"), True)
     End Function
     Private Function DocumentLockAllowed(ByVal lockAction As String) As Boolean
-        Return SilaPermissionEvaluator.CanLockDocument(SilaDocumentStateAction.DocumentLockKey(CLng(FormType_Number), lockAction))
+        Return SilaPermissionEvaluator.CanLockDocument(VelratoDocumentStateAction.DocumentLockKey(CLng(FormType_Number), lockAction))
     End Function
     Private Sub ShowDocumentLockLabel(ByVal noEditPermission As Boolean)
         _documentLabelForNoEdit = noEditPermission

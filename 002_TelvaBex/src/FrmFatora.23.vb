@@ -92,7 +92,7 @@ Partial Public Class FrmFatora
 
     Private Function DocumentStoreCondition() As String
         Try
-            Dim bookBranchId As Long = VelratoDimensionTags.ToId(BranchID.Text)
+            Dim bookBranchId As Long = SilaDimensionTags.ToId(BranchID.Text)
             If bookBranchId > 0 AndAlso
                VelratoBranchScope.IsOtherBranchBook(bookBranchId) AndAlso
                VelratoBranchScope.BookAllowed(bookBranchId) Then
@@ -141,7 +141,7 @@ Partial Public Class FrmFatora
         ExternalRef.Visible = strictBook
         LabelExternalRef.Visible = strictBook
         If strictBook Then
-            VelratoDimensionUi.ShareRowFromLeft(FatoraNote, LabelExternalRef)
+            SilaDimensionUi.ShareRowFromLeft(FatoraNote, LabelExternalRef)
         ElseIf FatoraNote.Left > _fatoraNoteBounds.Left Then
             ' N° المرجع معطل: استرجع رقعة الخريطة إلى امتدادها الأصلي.
             FatoraNote.SetBounds(_fatoraNoteBounds.Left, FatoraNote.Top,

@@ -10,7 +10,7 @@ Partial Public Class FrmFatora
     Private Sub RepairCashierBarcodeReadOnly()
         ' Every condition must hold. A disabled editor, a loaded item, a deleted document or an
         ' invoice awaiting reopen keep the editor read-only.
-        If SilaStartupPerformanceSwitches.ShortcutQueueNoSilentDrop AndAlso
+        If VelratoStartupPerformanceSwitches.ShortcutQueueNoSilentDrop AndAlso
            Not HasPendingItemEntry() AndAlso
            ItemBarcode.ReadOnly AndAlso ItemBarcode.Enabled AndAlso
            OBJ.ToDec(ItemID.Text, Nothing) = 0 AndAlso
@@ -21,8 +21,8 @@ Partial Public Class FrmFatora
     End Sub
 
     Private Sub TraceShortcutEnqueue(ByVal itemId As Long, ByVal outcome As String)
-        If SilaWorkspacePerformanceOptions.EnablePerformanceTrace AndAlso
-           SilaStartupPerformanceSwitches.EntryDeepTrace Then
+        If VelratoWorkspacePerformanceOptions.EnablePerformanceTrace AndAlso
+           VelratoStartupPerformanceSwitches.EntryDeepTrace Then
             SilaWorkspacePerformanceTrace.Write("shortcut.enqueue", "FrmFatora",
                 "item=" & itemId.ToString(Globalization.CultureInfo.InvariantCulture) &
                 ";result=" & outcome)
@@ -33,7 +33,7 @@ Partial Public Class FrmFatora
         TraceShortcutEnqueue(itemId, "refused:" & reason)
         ' A shortcut item that cannot be entered also cancels any deferred approve/new-invoice.
         CancelCashierCommand("أُلغي الطلب المؤجل بسبب تعذر إدخال صنف.", True)
-        If SilaStartupPerformanceSwitches.ShortcutQueueNoSilentDrop Then
+        If VelratoStartupPerformanceSwitches.ShortcutQueueNoSilentDrop Then
             CashierEntryHint(message, True, False)
         End If
     End Sub
@@ -57,7 +57,7 @@ Partial Public Class FrmFatora
     Private Sub UpdateEntryQueueIndicator()
         If LabelItemBarcode Is Nothing OrElse IsDisposed OrElse Disposing Then Return
         Dim count = _typeAheadBarcodes.Count
-        If count > 0 AndAlso SilaStartupPerformanceSwitches.EntryQueueAll Then
+        If count > 0 AndAlso VelratoStartupPerformanceSwitches.EntryQueueAll Then
             ' The original caption is saved only once, so later counts never overwrite the text
             ' that will be restored.
             If _entryQueueLabelBase Is Nothing Then
@@ -95,7 +95,7 @@ Partial Public Class FrmFatora
                 Continue For
             End If
             Dim droppedItemId As Long
-            If SilaStartupPerformanceSwitches.ShortcutQueueNoSilentDrop AndAlso
+            If VelratoStartupPerformanceSwitches.ShortcutQueueNoSilentDrop AndAlso
                Long.TryParse(entry.Substring(TypeAheadItemMarker.Length), droppedItemId) Then
                 ' Each refused item also cancels any deferred approve/new-invoice, so the document
                 ' is not approved without the items that were dropped.
@@ -106,7 +106,7 @@ Partial Public Class FrmFatora
 
     ' True when target sits inside a grid of the item shortcut tile panel.
     Friend Function IsShortcutTileTarget(ByVal target As Control) As Boolean
-        If Not SilaStartupPerformanceSwitches.EntryQueueAll OrElse ItemShortcutPanel Is Nothing OrElse
+        If Not VelratoStartupPerformanceSwitches.EntryQueueAll OrElse ItemShortcutPanel Is Nothing OrElse
            Not ItemShortcutPanel.Visible Then Return False
         Dim tileGridSeen As Boolean = False
         Dim cur As Control = target
@@ -161,14 +161,14 @@ Partial Public Class FrmFatora
             Dim fresh = message.Msg = &H100 AndAlso
                 (message.LParam.ToInt64() And &H40000000) = 0
             If keyCode = Keys.Escape AndAlso
-               SilaStartupPerformanceSwitches.ShortcutQueueNoSilentDrop Then
+               VelratoStartupPerformanceSwitches.ShortcutQueueNoSilentDrop Then
                 If fresh Then CancelCashierTypeAhead()
                 ' Escape is swallowed on both key-down and key-up while entry is busy, so it never
                 ' reaches the editors.
                 Return True
             End If
             Dim modifiers = Control.ModifierKeys
-            If SilaStartupPerformanceSwitches.EntryQueueCommands AndAlso
+            If VelratoStartupPerformanceSwitches.EntryQueueCommands AndAlso
                (keyCode = Keys.F1 OrElse keyCode = Keys.F12) AndAlso
                (modifiers And (Keys.Control Or Keys.Alt)) = Keys.None Then
                 If fresh Then
@@ -185,7 +185,7 @@ Partial Public Class FrmFatora
                 Return True
             End If
         End If
-        If Not SilaStartupPerformanceSwitches.EntryQueueCommands Then Return False
+        If Not VelratoStartupPerformanceSwitches.EntryQueueCommands Then Return False
         Dim commandButton = ((target Is BtnFatoraDon OrElse target Is BtnNewFatore) AndAlso
             target.Enabled AndAlso target.Visible)
         ' WM_LBUTTONDOWN, WM_LBUTTONDBLCLK
@@ -558,7 +558,7 @@ Partial Public Class FrmFatora
     End Function
 
     Private Sub StartInvoiceEntryGap()
-        If Not SilaStartupPerformanceSwitches.EntryDeepTrace OrElse Not SilaWorkspacePerformanceOptions.EnablePerformanceTrace Then Return
+        If Not VelratoStartupPerformanceSwitches.EntryDeepTrace OrElse Not VelratoWorkspacePerformanceOptions.EnablePerformanceTrace Then Return
         _entryGapOperation = _invoiceEntryTraceID
         ' Without an operation ID no gap timing starts.
         If _entryGapOperation Is Nothing Then Return

@@ -64,8 +64,8 @@ Partial Public Class FrmFatora
     Private Function BuildInvoiceLineDimensionFixSql() As String
         Dim StoreIDValue As Long = CLng(OBJ.ToDec(StoreID.Text, Nothing))
         Dim TreeCostIDValue As Long = CLng(OBJ.ToDec(TreeCostID.Text, Nothing))
-        Dim ProjectIDValue As Long = VelratoDimensionTags.ToId(ProjectID.Text)
-        Dim BranchIDValue As Long = VelratoDimensionTags.ToId(BranchID.Text)
+        Dim ProjectIDValue As Long = SilaDimensionTags.ToId(ProjectID.Text)
+        Dim BranchIDValue As Long = SilaDimensionTags.ToId(BranchID.Text)
         Dim oldHeaderDr As DataRow = GetInvoiceOriginalHeader()
         ' With no original header, or no usable StoreID in it, the new store stands in. The store
         ' rule then only fills lines whose store is empty or 0.
@@ -75,7 +75,7 @@ Partial Public Class FrmFatora
         ' header store 3, new store 5: lines with NULL, 0 or 3 become 5, and a line on store 7
         ' keeps 7. The WHERE clause skips lines that already match, so rows that need no change
         ' are not rewritten.
-        Return "UPDATE TblFatoraHaraka SET StoreID=" & If(FormType_Number = 14, "StoreID", "CASE WHEN ISNULL(StoreID,0) IN (0," & oldInternalStoreID & ") THEN " & StoreIDValue.ToString(CultureInfo.InvariantCulture) & " ELSE StoreID END") & ", TreeCostID=" & TreeCostIDValue & ", ProjectID=" & VelratoDimensionTags.SqlValue(ProjectIDValue) & ", BranchID=" & VelratoDimensionTags.SqlValue(BranchIDValue) &
+        Return "UPDATE TblFatoraHaraka SET StoreID=" & If(FormType_Number = 14, "StoreID", "CASE WHEN ISNULL(StoreID,0) IN (0," & oldInternalStoreID & ") THEN " & StoreIDValue.ToString(CultureInfo.InvariantCulture) & " ELSE StoreID END") & ", TreeCostID=" & TreeCostIDValue & ", ProjectID=" & SilaDimensionTags.SqlValue(ProjectIDValue) & ", BranchID=" & SilaDimensionTags.SqlValue(BranchIDValue) &
                " WHERE FatoraID=" & OBJ.ToDec(FatoraID.Text, Nothing) &
                " AND DocumentType=" & DocumentType_Sheet &
                " AND (" & If(FormType_Number = 14, "ISNULL(StoreID, 0)<>" & StoreIDValue, "(ISNULL(StoreID, 0) IN (0," & oldInternalStoreID & ") AND ISNULL(StoreID, 0)<>" & StoreIDValue & ")") & " OR ISNULL(TreeCostID, 0)<>" & TreeCostIDValue & " OR ISNULL(ProjectID, 0)<>" & ProjectIDValue & " OR ISNULL(BranchID, 0)<>" & BranchIDValue & ")"
@@ -176,7 +176,7 @@ Partial Public Class FrmFatora
     End Sub
     Private Sub ShowWriterRefusal(stage As String, err As String, genericText As String)
         ' No dialog appears while closing for an outage or after the company link is lost.
-        If _closingForOutage OrElse VelratoCompanyLinkState.IsLost Then Return
+        If _closingForOutage OrElse SilaCompanyLinkState.IsLost Then Return
         Dim e As String = If(err, "").Trim()
         ' When the diagnostics return the error text unchanged, that raw text is shown under the
         ' fixed title. Otherwise the caller's generic text is used.

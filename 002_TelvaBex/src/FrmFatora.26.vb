@@ -16,7 +16,7 @@ Partial Public Class FrmFatora
 
             ' An empty colour together with UseForeColor = False puts the note back to the default
             ' text colour after an earlier red or green state.
-            SilaWorkspaceThemeHelper.ApplySemanticForeground(FatoraGridNote, Drawing.Color.Empty)
+            VelratoWorkspaceThemeHelper.ApplySemanticForeground(FatoraGridNote, Drawing.Color.Empty)
             FatoraGridNote.Properties.Appearance.Options.UseForeColor = False
             ' Amounts are shown only when TreeID is zero and the form type is 1 or 3. Otherwise
             ' the note is blanked.
@@ -67,13 +67,13 @@ Partial Public Class FrmFatora
             ' A row whose FatoraID converts to zero counts as not found, the same as a missing
             ' table or no rows.
             If IsNothing(DT) OrElse DT.Rows.Count = 0 OrElse FID = 0 Then
-                SilaWorkspaceThemeHelper.ApplySemanticForeground(FatoraGridNote, Drawing.Color.Red)
+                VelratoWorkspaceThemeHelper.ApplySemanticForeground(FatoraGridNote, Drawing.Color.Red)
                 FatoraGridNote.Properties.Appearance.Options.UseForeColor = True
 
                 FatoraGridNote.Text = "لـم يتم " & ActionText & " الفاتورة!!. يرجى التأكد"
             Else
 
-                SilaWorkspaceThemeHelper.ApplySemanticForeground(FatoraGridNote, Drawing.Color.Green)
+                VelratoWorkspaceThemeHelper.ApplySemanticForeground(FatoraGridNote, Drawing.Color.Green)
                 FatoraGridNote.Properties.Appearance.Options.UseForeColor = True
 
                 Dim TypeName As String = OBJ.GetValue("SELECT SheetName FROM TblSheet WHERE SheetID=" & DType, "SheetName")
@@ -97,7 +97,7 @@ Partial Public Class FrmFatora
         ' The batched path runs only when the switch is on, the sheet is POS or restaurant, a
         ' trace is active and MultiSelect is already on. Any other case falls through to the plain
         ' path below.
-        If SilaStartupPerformanceSwitches.InvoiceEntryFocusRowOnce AndAlso
+        If VelratoStartupPerformanceSwitches.InvoiceEntryFocusRowOnce AndAlso
                (Sheet_Fatora_POS = 1 OrElse Sheet_Fatora_Resturant = 1) Then
 
             If _invoiceEntryTraceID IsNot Nothing AndAlso
@@ -507,7 +507,7 @@ Partial Public Class FrmFatora
                 TempDocumentType)
         End If
 
-        Return SilaReadOnlyDataLoader.ExecuteInvoiceDisplayReadAsync(
+        Return VelratoReadOnlyDataLoader.ExecuteInvoiceDisplayReadAsync(
             {
                 BuildFillGridQuery(Query, TarkebaNisbaQuery, TempFatoraID, TempDocumentType),
                 BuildFillGridTotalsQuery(Query, TempFatoraID, TempDocumentType)
@@ -534,7 +534,7 @@ Partial Public Class FrmFatora
                 TempDocumentType)
         End If
 
-        Return SilaReadOnlyDataLoader.ExecuteInvoiceDisplayReadAsync(
+        Return VelratoReadOnlyDataLoader.ExecuteInvoiceDisplayReadAsync(
             {
                 BuildFillGridQuery(SingleRowQuery, TarkebaNisbaQuery, TempFatoraID, TempDocumentType),
                 BuildFillGridTotalsQuery(Query, TempFatoraID, TempDocumentType)
@@ -553,7 +553,7 @@ Partial Public Class FrmFatora
         Dim NewRowsQuery As String =
             Query & " AND b.IDNumber>" & afterIDNumber.ToString(Globalization.CultureInfo.InvariantCulture)
 
-        Return SilaReadOnlyDataLoader.ExecuteInvoiceDisplayReadAsync(
+        Return VelratoReadOnlyDataLoader.ExecuteInvoiceDisplayReadAsync(
             {
                 BuildFillGridQuery(NewRowsQuery, TarkebaNisbaQuery, TempFatoraID, TempDocumentType),
                 BuildFillGridTotalsQuery(Query, TempFatoraID, TempDocumentType)

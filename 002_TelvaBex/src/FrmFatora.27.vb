@@ -440,7 +440,7 @@ Partial Public Class FrmFatora
     Sub FillUnity(Optional Query As String = "")
         ' Excludes the default unit. Query is appended as raw SQL after the filter, so it must
         ' start with AND.
-        Dim DT As DataTable = SilaReadOnlyDataLoader.ExecuteDataTable("SELECT * FROM TblUnity WHERE ItemID=" & OBJ.ToDec(ItemID.Text) & " AND ( UnitDefult IS NULL OR UnitDefult=0) " & Query, InvoiceMinimumRowHeight)
+        Dim DT As DataTable = VelratoReadOnlyDataLoader.ExecuteDataTable("SELECT * FROM TblUnity WHERE ItemID=" & OBJ.ToDec(ItemID.Text) & " AND ( UnitDefult IS NULL OR UnitDefult=0) " & Query, InvoiceMinimumRowHeight)
         GridControl2.DataSource = DT
     End Sub
 
@@ -448,7 +448,7 @@ Partial Public Class FrmFatora
         Dim DT As DataTable
         ' Query goes in before GROUP BY, so it must continue the WHERE clause. Balances are summed
         ' for each store and expiry date.
-        DT = SilaReadOnlyDataLoader.ExecuteDataTable("SELECT SlahiaDate, (SELECT StoreName FROM TblStore WHERE StoreID=a.StoreID) AS SlahiaStoreName, SUM(SlahiaMelsavel) AS SlahiaMelsavel  FROM TblSlahiaDate a WHERE ItemID=" & OBJ.ToDec(ItemID.Text) & " " & Query & " GROUP BY StoreID, SlahiaDate ORDER BY SlahiaDate ", InvoiceMinimumRowHeight)
+        DT = VelratoReadOnlyDataLoader.ExecuteDataTable("SELECT SlahiaDate, (SELECT StoreName FROM TblStore WHERE StoreID=a.StoreID) AS SlahiaStoreName, SUM(SlahiaMelsavel) AS SlahiaMelsavel  FROM TblSlahiaDate a WHERE ItemID=" & OBJ.ToDec(ItemID.Text) & " " & Query & " GROUP BY StoreID, SlahiaDate ORDER BY SlahiaDate ", InvoiceMinimumRowHeight)
         GridControl4.DataSource = DT
     End Sub
 
@@ -460,7 +460,7 @@ Partial Public Class FrmFatora
         ' MobileNo 0712 gives 44712. When an account belongs to several groups, the highest
         ' CustomerGroupID wins. OUTER APPLY keeps accounts with no group, and their group columns
         ' are then null.
-        Dim treeInfoDT As DataTable = SilaReadOnlyDataLoader.ExecuteDataTable("
+        Dim treeInfoDT As DataTable = VelratoReadOnlyDataLoader.ExecuteDataTable("
             SELECT TOP(1)
                 (CONVERT(nvarchar, t.TreeNum) + N'-' + t.TreeName) AS TreeDisplayName,
                 ISNULL(t.ContCode, N'') + CASE

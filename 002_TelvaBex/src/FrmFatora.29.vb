@@ -125,12 +125,12 @@ Partial Public Class FrmFatora
             ' Quantity-only permits, and type 16 awaiting pricing, get their journal removed
             ' instead of built. Leaving the Using without Commit rolls the transaction back,
             ' including the type 15 cost stamp.
-            If (FormType_Number = 15 OrElse FormType_Number = 16) AndAlso inumber > 0 AndAlso (VelratoOrderPermitPosting.IsQuantityOnly(OBJ.SQLconn.ConnectionString, DocumentType_Sheet, inumber) OrElse FormType_Number = 16 AndAlso VelratoOrderPermitPosting.IsAwaitingPricingReceipt(OBJ.SQLconn.ConnectionString, DocumentType_Sheet, inumber)) Then
+            If (FormType_Number = 15 OrElse FormType_Number = 16) AndAlso inumber > 0 AndAlso (SilaOrderPermitPosting.IsQuantityOnly(OBJ.SQLconn.ConnectionString, DocumentType_Sheet, inumber) OrElse FormType_Number = 16 AndAlso SilaOrderPermitPosting.IsAwaitingPricingReceipt(OBJ.SQLconn.ConnectionString, DocumentType_Sheet, inumber)) Then
                 Using journalConnection As New SqlConnection(OBJ.SQLconn.ConnectionString)
                     journalConnection.Open()
                     Using journalTransaction = journalConnection.BeginTransaction()
-                        If FormType_Number = 15 Then VelratoOrderPermitPosting.StampIssueCost(journalConnection, journalTransaction, DocumentType_Sheet, inumber)
-                        VelratoOrderPermitPosting.RemoveJournal(journalConnection, journalTransaction, DocumentType_Sheet, inumber, FatoraQaidID)
+                        If FormType_Number = 15 Then SilaOrderPermitPosting.StampIssueCost(journalConnection, journalTransaction, DocumentType_Sheet, inumber)
+                        SilaOrderPermitPosting.RemoveJournal(journalConnection, journalTransaction, DocumentType_Sheet, inumber, FatoraQaidID)
                         journalTransaction.Commit()
                     End Using
                 End Using
@@ -243,9 +243,9 @@ Partial Public Class FrmFatora
 
                 ' The project and branch tags are written before the lines. Any tag error stops
                 ' the save before lines are posted.
-                ERR = VelratoDimensionTags.SyncQaidNoProject(QaidID.Text, ProjectID.Text, ProjectItemID.Text)
+                ERR = SilaDimensionTags.SyncQaidNoProject(QaidID.Text, ProjectID.Text, ProjectItemID.Text)
                 If ERR <> "" Then FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmFatora.SaveTblQaid", Me, ERR, "") : Exit Sub
-                ERR = VelratoDimensionTags.SyncQaidBranch(QaidID.Text, 0, 0, BranchID.Text)
+                ERR = SilaDimensionTags.SyncQaidBranch(QaidID.Text, 0, 0, BranchID.Text)
                 If ERR <> "" Then FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmFatora.SaveTblQaid", Me, ERR, "") : Exit Sub
 
                 ' TreeIDs is handed over here and is not used again in this method.

@@ -75,7 +75,7 @@ Partial Public Class FrmFatora
     Private Function ReadWindowPrefs() As String
         Try
             If WindowPrefsReader IsNot Nothing Then Return WindowPrefsReader.Invoke()
-            Return SilaInvoiceWindowPreferences.ReadStored()
+            Return VelratoInvoiceWindowPreferences.ReadStored()
         Catch
             ' Failures return an empty string instead of throwing.
             Return ""
@@ -88,7 +88,7 @@ Partial Public Class FrmFatora
                 ' applies the transform itself.
                 WindowPrefsWriter.Invoke(transform(ReadWindowPrefs()))
             Else
-                SilaInvoiceWindowPreferences.UpdateStored(transform)
+                VelratoInvoiceWindowPreferences.UpdateStored(transform)
             End If
         Catch
             '--- A failed remember must never break opening an invoice.
@@ -102,7 +102,7 @@ Partial Public Class FrmFatora
             If OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing OrElse CLng(OBJ.ToDec(DocumentType_Sheet, Nothing)) = 0 Then Return ""
             ' The key combines connection string, user and sheet, so each database, user and book
             ' has its own flag.
-            Return SilaInvoiceSidePanelPreferences.CreateKey(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(User, Nothing)), CLng(DocumentType_Sheet))
+            Return VelratoInvoiceSidePanelPreferences.CreateKey(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(User, Nothing)), CLng(DocumentType_Sheet))
         Catch
             Return ""
         End Try
@@ -121,12 +121,12 @@ Partial Public Class FrmFatora
         Dim book As String = WindowBookKey()
         ' The POS slot applies when the sheet flag is 1 or the stored per-book flag marks this
         ' book as POS.
-        Dim pos As Boolean = Sheet_Fatora_POS = 1 OrElse SilaInvoiceWindowPreferences.IsPosBook(prefs, book)
+        Dim pos As Boolean = Sheet_Fatora_POS = 1 OrElse VelratoInvoiceWindowPreferences.IsPosBook(prefs, book)
         _windowSlotPos = pos
         Dim stored As SilaInvoiceWindowChoice
         Dim remembered As Boolean =
-            SilaInvoiceWindowPreferences.TryRead(prefs, pos, stored)
-        Return SilaInvoiceWindowPreferences.Resolve(
+            VelratoInvoiceWindowPreferences.TryRead(prefs, pos, stored)
+        Return VelratoInvoiceWindowPreferences.Resolve(
             _windowDesignSize, work, remembered, stored, maximized)
     End Function
 
@@ -156,7 +156,7 @@ Partial Public Class FrmFatora
                 Dim book As String = WindowBookKey()
                 ' The book flag is written before deciding, so the slot it reads agrees with the
                 ' new sheet flag; otherwise a book stored as POS would keep the POS slot.
-                UpdateWindowPrefs(Function(prefs) SilaInvoiceWindowPreferences.SetBook(prefs, book, pos))
+                UpdateWindowPrefs(Function(prefs) VelratoInvoiceWindowPreferences.SetBook(prefs, book, pos))
                 Try
                     _windowPlacing = True
                     Dim work As Rectangle =
@@ -271,7 +271,7 @@ Partial Public Class FrmFatora
                 choice.Height = normal.Height
                 choice.Maximized = maximized
                 Dim book As String = WindowBookKey()
-                UpdateWindowPrefs(Function(prefs) SilaInvoiceWindowPreferences.SetSlot(prefs, pos, choice, book))
+                UpdateWindowPrefs(Function(prefs) VelratoInvoiceWindowPreferences.SetSlot(prefs, pos, choice, book))
             Catch
             End Try
         End If
@@ -343,8 +343,8 @@ Partial Public Class FrmFatora
         End If
         Dim connectionString As String = OBJ.SQLconn.ConnectionString
         Try
-            Dim userNumber As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
-            Dim scopeIdentity As String = SilaWorkspaceAuthorizationService.CurrentScopeIdentity()
+            Dim userNumber As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
+            Dim scopeIdentity As String = VelratoWorkspaceAuthorizationService.CurrentScopeIdentity()
             Dim marbleService As New SilaMarbleFactoryService(connectionString, userNumber, MarbleCompanyGuard(connectionString, userNumber, scopeIdentity))
             Dim result As SilaMarbleCloneResult = marbleService.CloneInvoiceDetails(sourceInvoice, sourceSheet, newInvoice, newSheet, map, Nothing)
             If Not result.TargetSupportsMarble Then

@@ -271,7 +271,7 @@ Partial Public Class FrmFatora
 
         Dim recordContext As VelratoPermissionContext = Nothing
         ' A header row that cannot produce a permission record denies printing.
-        If Not VelratoInvoicePrintRecordContext.TryCreate(
+        If Not SilaInvoicePrintRecordContext.TryCreate(
             row,
             context.Journal.FatoraID,
             context.Journal.DocumentType,
@@ -281,7 +281,7 @@ Partial Public Class FrmFatora
         End If
 
         Return VelratoPermissionEvaluator.Evaluate(
-            VelratoPermissionCatalog.DocumentPermissionKey(context.BaseType, "Print"),
+            SilaPermissionCatalog.DocumentPermissionKey(context.BaseType, "Print"),
             recordContext,
             False).ExecuteAllowed
     End Function
@@ -371,11 +371,11 @@ Partial Public Class FrmFatora
         ' The balance is hidden when it was omitted, is missing or stale, the user chose to hide
         ' it, or the base type is 5 or 17.
         If context.BalanceOmitted OrElse context.BalanceResult Is Nothing OrElse
-           Not VelratoScopedAccountBalance.IsCurrent(context.BalanceResult) OrElse ChHideTreeMelsavel.Checked OrElse
+           Not SilaScopedAccountBalance.IsCurrent(context.BalanceResult) OrElse ChHideTreeMelsavel.Checked OrElse
            context.BaseType = 5 OrElse context.BaseType = 17 Then
             VelratoCustomerPrintFields.HideUnavailableBalance(report)
         ElseIf report.Parameters("LblTreeMelsavel") IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(Convert.ToString(report.Parameters("LblTreeMelsavel").Value)) Then
-            Dim branchName = VelratoScopedAccountBalance.PrintBranchName(context.BalanceResult)
+            Dim branchName = SilaScopedAccountBalance.PrintBranchName(context.BalanceResult)
             If branchName <> "" Then
                 branchName &= " — "
                 ' This check keeps the branch prefix from being added twice when the policy is
@@ -392,8 +392,8 @@ Partial Public Class FrmFatora
         Dim showSarPay = context.SalePricesAllowed AndAlso
                          Not OrderWfPermitPricesHidden(CInt(context.BaseType)) AndAlso
                          Not context.PriceSuppressedOutputs.TryGetValue(report, deferredReportSalePrices)
-        Dim showItemPurchasePrices = showSarPay AndAlso VelratoInventoryReportQueryPolicy.CanViewCosts()
-        VelratoInventoryReportQueryPolicy.ProtectInvoiceReport(
+        Dim showItemPurchasePrices = showSarPay AndAlso SilaInventoryReportQueryPolicy.CanViewCosts()
+        SilaInventoryReportQueryPolicy.ProtectInvoiceReport(
             report, showSarPay, showItemPurchasePrices,
             VelratoPermissionEvaluator.CanExecute("inventory.balance.access", False))
 

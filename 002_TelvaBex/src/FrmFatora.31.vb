@@ -74,7 +74,7 @@ Partial Public Class FrmFatora
     Private Function ReadSavedInvoicePrintValue(ByVal sql As String, ByVal column As String,
         ByVal context As InvoicePrintReadContext) As String
         If Not IsSavedInvoicePrintOutputAllowed(context, False) Then Throw New DBConcurrencyException("تغير سياق طباعة الفاتورة.")
-        Using data As DataTable = SilaReadOnlyDataLoader.ExecuteDataTableWithConnection(sql,
+        Using data As DataTable = VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection(sql,
                 InvoiceMinimumRowHeight, context.Journal.ConnectionString, Nothing)
             ' This check runs after the query, so a value read from a document that changed
             ' meanwhile is discarded.
@@ -173,7 +173,7 @@ Partial Public Class FrmFatora
                 SetMissingPrintValue(row, "CurrFatoraAlsafy", total - discount)
             Next
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "Invoice.PrintMissingTotals", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "Invoice.PrintMissingTotals", "", Nothing)
         End Try
     End Sub
     ''' <summary>
@@ -198,9 +198,9 @@ Partial Public Class FrmFatora
             End If
             ' With a print context, the branch comes from the saved header row and its captured
             ' connection, not from the form's BranchID box.
-            Return SilaBranchInfoProvider.ReadInfoCaptured(GetPrintDecimal(printContext.SavedHeaderRow, "BranchID"), printContext.Journal.ConnectionString)
+            Return VelratoBranchInfoProvider.ReadInfoCaptured(GetPrintDecimal(printContext.SavedHeaderRow, "BranchID"), printContext.Journal.ConnectionString)
         End If
-        Return SilaBranchInfoProvider.ReadInfo(BranchID.Text)
+        Return VelratoBranchInfoProvider.ReadInfo(BranchID.Text)
     End Function
     Private Function IsFatoraFormUnavailableForPrint() As Boolean
         Return IsDisposed OrElse Disposing
@@ -211,8 +211,8 @@ Partial Public Class FrmFatora
         If userNo = 0 Then Return ""
         Dim sql As String = "SELECT UserSingPath FROM TblUser WHERE UserNo=" & userNo
         Dim dtUserSignPath As DataTable = If(capturedSource Is Nothing,
-            SilaReadOnlyDataLoader.ExecuteDataTable(sql, InvoiceMinimumRowHeight),
-            SilaReadOnlyDataLoader.ExecuteDataTableWithConnection(sql, InvoiceMinimumRowHeight, capturedSource, Nothing))
+            VelratoReadOnlyDataLoader.ExecuteDataTable(sql, InvoiceMinimumRowHeight),
+            VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection(sql, InvoiceMinimumRowHeight, capturedSource, Nothing))
         If IsNothing(dtUserSignPath) OrElse dtUserSignPath.Rows.Count = 0 OrElse
            IsDBNull(dtUserSignPath.Rows(0)("UserSingPath")) Then Return ""
         Return dtUserSignPath.Rows(0)("UserSingPath").ToString()

@@ -176,7 +176,7 @@ Partial Public Class FrmFatora
             ' When order entry is enabled, an order link is required except on document types 17
             ' and 18. Users with SkipFatoraGarmetra 0 are blocked. Others are asked, and answering Yes
             ' stops so the order can be entered first.
-            If VelratoLegacyOrderLink.UiVisible AndAlso ProgDr("EnterFatoraGarmetra") = 1 And
+            If SilaLegacyOrderLink.UiVisible AndAlso ProgDr("EnterFatoraGarmetra") = 1 And
                (DocumentType_Sheet <> 17 And DocumentType_Sheet <> 18) And OBJ.ToDec(OBJ.ToDec(FatoraGarmetraPayShraID.Text)) = 0 Then
                 Dim FatoraGarmetraPayShraType_ = FatoraGarmetraPayShraType.Text
                 If FatoraGarmetraPayShraType_ = "" Then FatoraGarmetraPayShraType_ = "أمر بيع/ شراء"

@@ -22,7 +22,7 @@ Partial Public Class FrmFatora
         Dim TempTblNoName As String
 
         If FormType_Number <> 0 Then
-            Dim SheetCondition As String = SilaBranchScope.BookCondition("BranchID")
+            Dim SheetCondition As String = VelratoBranchScope.BookCondition("BranchID")
             If OBJ.ToDec(User) <> 0 Then
                 SheetCondition = SheetCondition & " AND SheetID IN (SELECT SheetID FROM TblGroupAndSheet WHERE GroupNo=(SELECT GroupNo FROM TblUser WHERE UserNo=" & User & "))"
             End If
@@ -34,7 +34,7 @@ Partial Public Class FrmFatora
             Dim SheetsCount As Integer = SheetDt.Rows.Count
             If SheetsCount > 1 Then
                 Using frm As New FrmSearch
-                    frm.Query = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5 FROM TblSheet WHERE Del<>1 AND DocumentType=" & MainFormType & SheetCondition & SilaInvoiceStartupCache.BookOrderBy("BranchID", "SheetID")
+                    frm.Query = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5 FROM TblSheet WHERE Del<>1 AND DocumentType=" & MainFormType & SheetCondition & VelratoInvoiceStartupCache.BookOrderBy("BranchID", "SheetID")
                     frm.GridView1.Columns.ColumnByName("colName").Caption = "اسـم الدفتر"
                     frm.Height = 400
                     frm.Text = "الـرجـاء إخـتـيـار دفـتـر"
@@ -230,7 +230,7 @@ Partial Public Class FrmFatora
                 ' default-unit price. 3 is cost, 2 and 1 are the ItemSarJJ and ItemSarJ lists, and
                 ' anything else is the default-unit price.
                 If FatoraSarType.SelectedIndex = 4 Then
-                    Dim ItemLastSalePrice = SilaFatoraLastSalePrice.TryGetLastSaleUnitPrice(OBJ.SQLconn.ConnectionString, OBJ.ToDec(ItemDr("ItemID")), OBJ.ToDec(TreeID.Text), OBJ.ToDec(CurrID.Text), 0, 0)
+                    Dim ItemLastSalePrice = VelratoFatoraLastSalePrice.TryGetLastSaleUnitPrice(OBJ.SQLconn.ConnectionString, OBJ.ToDec(ItemDr("ItemID")), OBJ.ToDec(TreeID.Text), OBJ.ToDec(CurrID.Text), 0, 0)
                     If ItemLastSalePrice.HasValue Then
                         ' The last sale price is taken per base unit and multiplied by this line's
                         ' unit factor.

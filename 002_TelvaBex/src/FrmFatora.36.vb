@@ -27,7 +27,7 @@ Partial Public Class FrmFatora
         Dim BookDT As New DataTable
 
         If DocumentType_Sheet <> 0 Then
-            BookDT = OBJ.GetDataTable("SELECT * FROM TblSheet WHERE Del<>1 AND SheetID=" & DocumentType_Sheet & SilaBranchScope.BookCondition("BranchID"))
+            BookDT = OBJ.GetDataTable("SELECT * FROM TblSheet WHERE Del<>1 AND SheetID=" & DocumentType_Sheet & VelratoBranchScope.BookCondition("BranchID"))
 
             If IsNothing(BookDT) OrElse BookDT.Rows.Count = 0 Then
                 XtraMessageBox.Show("يجـب تكوين دفـتـر أولا", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -43,7 +43,7 @@ Partial Public Class FrmFatora
 
             If FormType_Number <> 0 Then
 
-                Dim BookFilter = SilaBranchScope.BookCondition("BranchID")
+                Dim BookFilter = VelratoBranchScope.BookCondition("BranchID")
                 If OBJ.ToDec(User) <> 0 Then BookFilter &= " AND SheetID IN (SELECT SheetID FROM TblGroupAndSheet WHERE GroupNo=(SELECT GroupNo FROM TblUser WHERE UserNo=" & User & "))"
                 BookDT = OBJ.GetDataTable("SELECT * FROM TblSheet WHERE Del<>1 AND DocumentType=" & MainFormType & BookFilter)
 
@@ -58,7 +58,7 @@ Partial Public Class FrmFatora
                         Case Is > 1
 
                             Dim xFrm As New FrmSearch
-                            xFrm.Query = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5 FROM TblSheet WHERE Del<>1 AND DocumentType=" & MainFormType & BookFilter & SilaInvoiceStartupCache.BookOrderBy("BranchID", "SheetID")
+                            xFrm.Query = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5 FROM TblSheet WHERE Del<>1 AND DocumentType=" & MainFormType & BookFilter & VelratoInvoiceStartupCache.BookOrderBy("BranchID", "SheetID")
 
                             xFrm.GridView1.Columns.ColumnByName("colName").Caption = "اسـم الدفتر"
                             xFrm.Height = 400

@@ -41,7 +41,7 @@ Partial Class FrmFatora
     ' invoice's stamp when the sheet switches.
     Private Sub TouchOpenLease(Optional renew As Boolean = True)
         ' A closing window or a lost company link stamps nothing.
-        If _closingForOutage OrElse VelratoCompanyLinkState.IsLost OrElse IsDisposed OrElse Disposing Then Return
+        If _closingForOutage OrElse SilaCompanyLinkState.IsLost OrElse IsDisposed OrElse Disposing Then Return
 
         Dim fid As Long = CLng(OBJ.ToDec(FatoraID.Text, Nothing))
         Dim sheet As Long = CLng(OBJ.ToDec(DocumentType_Sheet, Nothing))
@@ -72,7 +72,7 @@ Partial Class FrmFatora
 
         If _branchLease IsNot Nothing Then
             ' Branch window — renew through the branch lease.
-            If renew Then _branchLease.Renew(VelratoCompanyLinkState.TokenFor(OBJ.SQLconn))
+            If renew Then _branchLease.Renew(SilaCompanyLinkState.TokenFor(OBJ.SQLconn))
         Else
             VelratoDocumentOpenLease.Claim(target, fid, sheet, CLng(OBJ.ToDec(User, Nothing)))
         End If

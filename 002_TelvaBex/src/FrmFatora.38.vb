@@ -33,7 +33,7 @@ Partial Public Class FrmFatora
             ' There are three entry paths. A sheet id chosen earlier is used directly. A form type
             ' from the main menu still needs a book. Neither closes the form.
             If DocumentType_Sheet <> 0 Then
-                dt3 = SilaInvoiceStartupCache.GetSheetById(CLng(DocumentType_Sheet))
+                dt3 = VelratoInvoiceStartupCache.GetSheetById(CLng(DocumentType_Sheet))
                 If IsNothing(dt3) OrElse dt3.Rows.Count = 0 Then
                     XtraMessageBox.Show("يجـب تكوين دفـتـر أولا", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Me.Close()
@@ -49,8 +49,8 @@ Partial Public Class FrmFatora
             ElseIf FormType_Number <> 0 Then
                 ' لـم يتم الإختيار من قبل بل تم تحميل الشاشة من القائمة الرئيسية حسب نوع الفاتورة
                 ' لذلك يجب الذهاب إلى إختيار كود الدفتر
-                Dim bookFilter = SilaInvoiceStartupCache.BuildSheetUserFilter()
-                dt3 = SilaInvoiceStartupCache.GetSheetsByFormType(CLng(FormType_Number), bookFilter)
+                Dim bookFilter = VelratoInvoiceStartupCache.BuildSheetUserFilter()
+                dt3 = VelratoInvoiceStartupCache.GetSheetsByFormType(CLng(FormType_Number), bookFilter)
                 If IsNothing(dt3) OrElse dt3.Rows.Count = 0 Then
                     XtraMessageBox.Show("لا يـوجد دفـاتر لإختيـارها, يجـب إنشاء دفاتـر أولا", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Me.Close()
@@ -63,7 +63,7 @@ Partial Public Class FrmFatora
                     If DTCount > 1 AndAlso Not _forceBookPicker Then
                         ' With more than one book and no forced picker, SingleSessionBranchBook
                         ' may return one row. That row then becomes the only book kept.
-                        Dim bookRow = SilaBranchScope.SingleSessionBranchBook(dt3, "BranchID")
+                        Dim bookRow = VelratoBranchScope.SingleSessionBranchBook(dt3, "BranchID")
                         If bookRow IsNot Nothing Then
                             ' Clone copies only the schema. ImportRow is needed because a row
                             ' still owned by dt3 cannot be added to another table with Rows.Add.
@@ -85,7 +85,7 @@ Partial Public Class FrmFatora
                         Dim F1 As New FrmSearch
                         F1.Query = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5" & _
                                    " FROM TblSheet WHERE Del<>1 AND DocumentType=" & FormType_Number & bookFilter & _
-                                   SilaInvoiceStartupCache.BookOrderBy("BranchID", "SheetID")
+                                   VelratoInvoiceStartupCache.BookOrderBy("BranchID", "SheetID")
                         Dim dtBooks As New DataTable()
                         dtBooks.Columns.Add("i", GetType(Integer))
                         dtBooks.Columns.Add("no", GetType(Long))
@@ -98,12 +98,12 @@ Partial Public Class FrmFatora
                         For Each book As DataRow In dt3.Rows
                             ' A row gets an empty branch label when the table has no BranchID
                             ' column or no branch session is active.
-                            Dim brLabel As String = If(hasBranchCol AndAlso SilaBranchSession.Active(), SilaBranchScope.BookBranchLabel(OBJ.ToDec(book("BranchID")), branchLabelCache), "")
+                            Dim brLabel As String = If(hasBranchCol AndAlso SilaBranchSession.Active(), VelratoBranchScope.BookBranchLabel(OBJ.ToDec(book("BranchID")), branchLabelCache), "")
                             dtBooks.Rows.Add(0, CLng(OBJ.ToDec(book("SheetID"))), book("SheetName"), book("TblNoName"), brLabel)
                         Next
                         F1.DT = dtBooks
                         F1.GridView1.Columns.ColumnByName("colName").Caption = "اسـم الدفتر"
-                        SilaBranchScope.ShowBookBranchColumn(F1)
+                        VelratoBranchScope.ShowBookBranchColumn(F1)
                         F1.Height = 400
                         F1.Text = "الـرجـاء إخـتـيـار دفـتـر"
                         Try
@@ -124,7 +124,7 @@ Partial Public Class FrmFatora
                         ' dt3 still holds the whole book list here, and DR2 below reads Rows(0).
                         ' The chosen book is therefore fetched again by its id. Without this, the
                         ' first listed book's settings would load instead of the chosen one.
-                        dt3 = SilaInvoiceStartupCache.GetSheetById(CLng(DocumentType_Sheet))
+                        dt3 = VelratoInvoiceStartupCache.GetSheetById(CLng(DocumentType_Sheet))
                         If IsNothing(dt3) OrElse dt3.Rows.Count = 0 Then
                             XtraMessageBox.Show("يجـب إختـيار دفـتـر أولا", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                             Me.Close()
@@ -152,7 +152,7 @@ Partial Public Class FrmFatora
             End If
 
             ' ── إقلاع سريع: تأجيل عناصر تحكم نوع الفاتورة ──
-            If SilaStartupPerformanceSwitches.InvoiceLazyBookPages Then
+            If VelratoStartupPerformanceSwitches.InvoiceLazyBookPages Then
                 ' With lazy pages on, the expense UI is built for type 14 or when
                 ' InvoiceExpenseUiApplies is true. The batch UI is built only for type 14.
                 If FormType_Number = 14 OrElse InvoiceExpenseUiApplies() Then InitializeInvoiceExpenseUi()
@@ -410,7 +410,7 @@ Partial Public Class FrmFatora
                     Exit Sub
                 Else
                     LblTitel.Text = SelectedSheetName
-                    SilaWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.MediumSeaGreen)
+                    VelratoWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.MediumSeaGreen)
                     TempTreeParentID = "Customer"
                     GroupItemCost.Visible = False
                     LabelSar.Text = "سعر البيع :"
@@ -447,7 +447,7 @@ Partial Public Class FrmFatora
                     Exit Sub
                 Else
                     LblTitel.Text = SelectedSheetName
-                    SilaWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.LightCoral)
+                    VelratoWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.LightCoral)
                     TempTreeParentID = "Supplier"
                     GroupSar.Enabled = True
                     GroupItemCost.Visible = True
@@ -491,7 +491,7 @@ Partial Public Class FrmFatora
                     ' 2, matching the type numbers of the invoices they return.
                     FormTypeMardod_Number = 1
                     LblTitel.Text = SelectedSheetName
-                    SilaWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.LightGoldenrodYellow)
+                    VelratoWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.LightGoldenrodYellow)
                     TempTreeParentID = "Customer"
                     GroupItemCost.Visible = False
                     LabelSar.Text = "سعر البيع :"
@@ -521,7 +521,7 @@ Partial Public Class FrmFatora
                 Else
                     FormTypeMardod_Number = 2
                     LblTitel.Text = SelectedSheetName
-                    SilaWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.LightSalmon)
+                    VelratoWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.LightSalmon)
                     TempTreeParentID = "Supplier"
                     GroupSar.Enabled = True
                     GroupItemCost.Visible = True
@@ -556,7 +556,7 @@ Partial Public Class FrmFatora
                     Exit Sub
                 Else
                     LblTitel.Text = SelectedSheetName
-                    SilaWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.LightSteelBlue)
+                    VelratoWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.LightSteelBlue)
                     TempTreeParentID = "Customer"
                     BtnSaveAsFinalFatora.Visible = True
                     ' This Tag marks the sales variant; types 13 and 18 set FinalFatoraShra
@@ -587,7 +587,7 @@ Partial Public Class FrmFatora
                     Exit Sub
                 Else
                     LblTitel.Text = SelectedSheetName
-                    SilaWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.LightBlue)
+                    VelratoWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.LightBlue)
                     TempTreeParentID = "Supplier"
                     BtnSaveAsFinalFatora.Visible = True
                     BtnSaveAsFinalFatora.Tag = "FinalFatoraShra"
@@ -612,7 +612,7 @@ Partial Public Class FrmFatora
                 LblTitel.Text = SelectedSheetName
                 ' Type 10 carries no prices. Price, sum, discount, cost and balance controls are
                 ' disabled or hidden, and the store group moves to the top left of its container.
-                SilaWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.Orange)
+                VelratoWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.Orange)
                 TempTreeParentID = ""
                 GroupSar.Enabled = False
                 SidePanelBottom.Visible = False
@@ -659,7 +659,7 @@ Partial Public Class FrmFatora
                     Exit Sub
                 Else
                     LblTitel.Text = SelectedSheetName
-                    SilaWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.LightGray)
+                    VelratoWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.LightGray)
                     TempTreeParentID = ""
                     GroupSar.Enabled = True
                     GroupItemCost.Visible = True
@@ -684,7 +684,7 @@ Partial Public Class FrmFatora
                     Exit Sub
                 Else
                     LblTitel.Text = SelectedSheetName
-                    SilaWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.Gainsboro)
+                    VelratoWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.Gainsboro)
                     TempTreeParentID = ""
                     TreeName.Enabled = False
                     GroupEntaj.Left = 3
@@ -704,7 +704,7 @@ Partial Public Class FrmFatora
             ElseIf FormType_Number = 15 Then
                 ' اذن صرف
                 LblTitel.Text = SelectedSheetName
-                SilaWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.LightGreen)
+                VelratoWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.LightGreen)
                 GroupItemCost.Visible = False
                 LabelSar.Text = "الـسـعر :"
                 FatoraPayShraName.Enabled = True
@@ -716,7 +716,7 @@ Partial Public Class FrmFatora
             ElseIf FormType_Number = 16 Then
                 ' اذن دخول
                 LblTitel.Text = SelectedSheetName
-                SilaWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.AliceBlue)
+                VelratoWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.AliceBlue)
                 GroupSar.Enabled = True
                 GroupItemCost.Visible = True
                 BtnConvertToFatoraPay.Visible = True
@@ -1160,14 +1160,14 @@ Partial Public Class FrmFatora
             End If
             If SelectedTreeCostID <> 0 Then
                 TreeCostID.Text = OBJ.ToDec(SelectedTreeCostID)
-                TreeCostName.Text = SilaInvoiceStartupCache.GetTreeCostName(SelectedTreeCostID)
+                TreeCostName.Text = VelratoInvoiceStartupCache.GetTreeCostName(SelectedTreeCostID)
                 SelectedTreeCostID = 0
             End If
 
             If SelectedGarmetraAmalID <> 0 Then
                 ' Preloads the work-order header and product and takes the account from
                 ' TreeDr("TreeID_TahtAltashgelCost"). When no row matches, nothing is filled.
-                Dim DT1 As DataTable = SilaReadOnlyDataLoader.ExecuteDataTable("SELECT * FROM TblGarmetraAmal WHERE GarmetraAmalID=" & OBJ.ToDec(SelectedGarmetraAmalID) & " AND DocumentType=" & OBJ.ToDec(SelectedGarmetraAmalDocumentType) & "", InvoiceMinimumRowHeight)
+                Dim DT1 As DataTable = VelratoReadOnlyDataLoader.ExecuteDataTable("SELECT * FROM TblGarmetraAmal WHERE GarmetraAmalID=" & OBJ.ToDec(SelectedGarmetraAmalID) & " AND DocumentType=" & OBJ.ToDec(SelectedGarmetraAmalDocumentType) & "", InvoiceMinimumRowHeight)
                 If Not IsNothing(DT1) AndAlso DT1.Rows.Count > 0 Then
                     GarmetraAmalID.Text = DT1.Rows(0)("GarmetraAmalID")
                     GarmetraAmalState.Text = DT1.Rows(0)("GarmetraAmalState")
@@ -1177,11 +1177,11 @@ Partial Public Class FrmFatora
                     SilaDimensionUi.FillProjectFromWorkOrder(DT1.Rows(0), ProjectID, ProjectName, ProjectItemID)
 
                     EntajItemID.Text = OBJ.ToDec(DT1.Rows(0)("ItemID"))
-                    EntajItemName.Text = Convert.ToString(SilaReadOnlyDataLoader.ExecuteScalar("SELECT TOP(1) ItemName FROM TblItem WHERE ItemID=" & OBJ.ToDec(EntajItemID.Text), InvoiceMinimumRowHeight))
+                    EntajItemName.Text = Convert.ToString(VelratoReadOnlyDataLoader.ExecuteScalar("SELECT TOP(1) ItemName FROM TblItem WHERE ItemID=" & OBJ.ToDec(EntajItemID.Text), InvoiceMinimumRowHeight))
 
 
                     TreeID.Text = OBJ.ToDec(TreeDr("TreeID_TahtAltashgelCost"))
-                    TreeName.Text = SilaInvoiceStartupCache.GetTreeNumName(CLng(OBJ.ToDec(TreeID.Text)))
+                    TreeName.Text = VelratoInvoiceStartupCache.GetTreeNumName(CLng(OBJ.ToDec(TreeID.Text)))
                     ClearItemDetails(False)
                 End If
             End If

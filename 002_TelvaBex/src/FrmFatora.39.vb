@@ -68,7 +68,7 @@ Partial Public Class FrmFatora
         ' During an outage close the form shuts without any of the checks below, because the
         ' database cannot be reached to save.
         If _closingForOutage Then Return
-        If VelratoCompanyLinkState.IsLost Then
+        If SilaCompanyLinkState.IsLost Then
             PrepareForOutageClose(Convert.ToString(DataBaseName), OBJ.SQLconn.ConnectionString)
             Return
         End If

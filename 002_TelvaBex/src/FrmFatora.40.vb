@@ -90,7 +90,7 @@ Partial Public Class FrmFatora
                                 deleteValuationNote = ConfirmManufacturingValuationPreview(False, False)
                                 If String.IsNullOrWhiteSpace(deleteValuationNote) Then Return
                             End If
-                            SilaInvoiceDocumentLifecycleService.Delete(
+                            VelratoInvoiceDocumentLifecycleService.Delete(
                                 OBJ.SQLconn.ConnectionString,
                                 CType(OBJ.ToDec(FatoraID.Text), Long),
                                 DocumentType_Sheet,
@@ -109,7 +109,7 @@ Partial Public Class FrmFatora
                             End While
 
                             If overflow IsNot Nothing Then
-                                SilaFailureDiagnostics.Capture(ex, "FrmFatora.BtnDelete_Click", "", Nothing)
+                                VelratoFailureDiagnostics.Capture(ex, "FrmFatora.BtnDelete_Click", "", Nothing)
                                 DevExpress.XtraEditors.XtraMessageBox.Show(Me,
                                     "حركات هذا المستند وأصنافه كثيرة جدًا فلم تكتمل معاينة أثر التكلفة، والحذف لم يتم. أعد المحاولة، وإن تكرر فاطلب من الدعم تقليص نطاق الحركات القديمة.",
                                     "تنبيــه",
@@ -187,13 +187,13 @@ Partial Public Class FrmFatora
                                     ' SchemaReady returns early on databases without the
                                     ' document-link tables. The empty transaction still commits.
                                     If SilaDocumentLinkService.SchemaReady(silaOrderSqlConnection, silaOrderTransaction) Then
-                                        SilaOrderDocumentFactory.AfterTargetStateChanged(silaOrderSqlConnection, silaOrderTransaction, DocumentType_Sheet, OBJ.ToDec(FatoraID.Text), User)
+                                        VelratoOrderDocumentFactory.AfterTargetStateChanged(silaOrderSqlConnection, silaOrderTransaction, DocumentType_Sheet, OBJ.ToDec(FatoraID.Text), User)
                                     End If
                                     silaOrderTransaction.Commit()
                                 End Using
                             End Using
                         Catch e2 As Exception
-                            SilaFailureDiagnostics.CustomerFailureMessage(e2, "FrmFatora.OrderWorkflowDeleteSync", e2.Message)
+                            VelratoFailureDiagnostics.CustomerFailureMessage(e2, "FrmFatora.OrderWorkflowDeleteSync", e2.Message)
                         End Try
                     End If
 

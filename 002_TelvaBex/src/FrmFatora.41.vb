@@ -178,7 +178,7 @@ Partial Public Class FrmFatora
             ' A sheet currency uses its stored rate, or 1 if none is stored, and is locked.
             ' Otherwise the system currency is used at rate 1, shown as "name - 1.0000".
             If Sheet_FatoraCurrID <> 0 Then
-                Dim CurrectDr = SilaInvoiceStartupCache.GetCurrencyName(Sheet_FatoraCurrID)
+                Dim CurrectDr = VelratoInvoiceStartupCache.GetCurrencyName(Sheet_FatoraCurrID)
                 CurrSarf.Text = OBJ.ToDec(StoredCurrencyRateOrOne(Sheet_FatoraCurrID), "n4")
                 CurrName.Text = CurrectDr & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
                 CurrID.Text = Sheet_FatoraCurrID
@@ -207,18 +207,18 @@ Partial Public Class FrmFatora
             ' source store.
             If (Sheet_FatoraStoreID <> 0) Then
                 StoreID.Text = Sheet_FatoraStoreID
-                StoreName.Text = SilaInvoiceStartupCache.GetStoreName(Sheet_FatoraStoreID)
+                StoreName.Text = VelratoInvoiceStartupCache.GetStoreName(Sheet_FatoraStoreID)
                 StoreName.Enabled = False
                 If (FormType_Number = 10) Then
                     FromStoreID.Text = Sheet_FatoraStoreID
-                    FromStoreName.Text = SilaInvoiceStartupCache.GetStoreName(Sheet_FatoraStoreID)
+                    FromStoreName.Text = VelratoInvoiceStartupCache.GetStoreName(Sheet_FatoraStoreID)
                     FromStoreName.Enabled = False
                 End If
             Else
                 If Not IsNothing(UserDr) Then
                     If (OBJ.ToDec(UserDr("StoreID")) <> 0) Then
                         StoreID.Text = UserDr("StoreID")
-                        StoreName.Text = SilaInvoiceStartupCache.GetStoreName(OBJ.ToDec(UserDr("StoreID")))
+                        StoreName.Text = VelratoInvoiceStartupCache.GetStoreName(OBJ.ToDec(UserDr("StoreID")))
                     End If
                 End If
                 If Not IsNothing(UserDr) AndAlso OBJ.ToDec(UserDr("ChangeStore")) = 0 Then
@@ -231,19 +231,19 @@ Partial Public Class FrmFatora
                         StoreID.Text = ""
                         StoreName.Text = ""
                     ElseIf OBJ.ToDec(StoreID.Text) <> 0 And StoreName.Text = "" Then
-                        StoreName.Text = SilaInvoiceStartupCache.GetStoreName(OBJ.ToDec(StoreID.Text))
+                        StoreName.Text = VelratoInvoiceStartupCache.GetStoreName(OBJ.ToDec(StoreID.Text))
                     End If
                 End If
             End If
             If (Sheet_FatoraEntajStoreID <> 0) Then
                 EntajStoreID.Text = Sheet_FatoraEntajStoreID
-                EntajStoreName.Text = SilaInvoiceStartupCache.GetStoreName(Sheet_FatoraEntajStoreID)
+                EntajStoreName.Text = VelratoInvoiceStartupCache.GetStoreName(Sheet_FatoraEntajStoreID)
                 EntajStoreName.Enabled = (UserDr Is Nothing) OrElse OBJ.ToDec(UserDr("ChangeStore")) <> 0
             Else
                 If Not IsNothing(UserDr) Then
                     If (OBJ.ToDec(UserDr("StoreID")) <> 0) Then
                         EntajStoreID.Text = UserDr("StoreID")
-                        EntajStoreName.Text = SilaInvoiceStartupCache.GetStoreName(OBJ.ToDec(UserDr("StoreID")))
+                        EntajStoreName.Text = VelratoInvoiceStartupCache.GetStoreName(OBJ.ToDec(UserDr("StoreID")))
                     End If
                 End If
                 If Not IsNothing(UserDr) AndAlso OBJ.ToDec(UserDr("ChangeStore")) = 0 Then
@@ -256,18 +256,18 @@ Partial Public Class FrmFatora
                         EntajStoreID.Text = ""
                         EntajStoreName.Text = ""
                     ElseIf OBJ.ToDec(EntajStoreID.Text) <> 0 And EntajStoreName.Text = "" Then
-                        EntajStoreName.Text = SilaInvoiceStartupCache.GetStoreName(OBJ.ToDec(EntajStoreID.Text))
+                        EntajStoreName.Text = VelratoInvoiceStartupCache.GetStoreName(OBJ.ToDec(EntajStoreID.Text))
                     End If
                 End If
 
             End If
             If (Sheet_FatoraTreeCostID <> 0) Then
                 TreeCostID.Text = Sheet_FatoraTreeCostID
-                TreeCostName.Text = SilaInvoiceStartupCache.GetTreeCostName(Sheet_FatoraTreeCostID)
+                TreeCostName.Text = VelratoInvoiceStartupCache.GetTreeCostName(Sheet_FatoraTreeCostID)
             ElseIf Not IsNothing(UserDr) Then
                 If (OBJ.ToDec(UserDr("TreeCostID")) <> 0) Then
                     TreeCostID.Text = UserDr("TreeCostID")
-                    TreeCostName.Text = SilaInvoiceStartupCache.GetTreeCostName(OBJ.ToDec(UserDr("TreeCostID")))
+                    TreeCostName.Text = VelratoInvoiceStartupCache.GetTreeCostName(OBJ.ToDec(UserDr("TreeCostID")))
                     ' For form type 10, the user's cost centre also fills both the source and the
                     ' target cost-centre fields.
                     If FormType_Number = 10 Then
@@ -320,22 +320,22 @@ Partial Public Class FrmFatora
                 If FormType_Number = 1 Then
                     If Sheet_TreeID_TotalPay <> 0 Then
                         TreeID_2.Text = Sheet_TreeID_TotalPay
-                        TreeName_2.Text = SilaInvoiceStartupCache.GetTreeName(OBJ.ToDec(TreeID_2.Text))
+                        TreeName_2.Text = VelratoInvoiceStartupCache.GetTreeName(OBJ.ToDec(TreeID_2.Text))
                     End If
                 ElseIf FormType_Number = 2 Then
                     If Sheet_TreeID_TotalShra <> 0 Then
                         TreeID_2.Text = Sheet_TreeID_TotalShra
-                        TreeName_2.Text = SilaInvoiceStartupCache.GetTreeName(OBJ.ToDec(TreeID_2.Text))
+                        TreeName_2.Text = VelratoInvoiceStartupCache.GetTreeName(OBJ.ToDec(TreeID_2.Text))
                     End If
                 ElseIf FormType_Number = 3 Then
                     If Sheet_TreeID_MardodPay <> 0 Then
                         TreeID_2.Text = Sheet_TreeID_MardodPay
-                        TreeName_2.Text = SilaInvoiceStartupCache.GetTreeName(OBJ.ToDec(TreeID_2.Text))
+                        TreeName_2.Text = VelratoInvoiceStartupCache.GetTreeName(OBJ.ToDec(TreeID_2.Text))
                     End If
                 ElseIf FormType_Number = 4 Then
                     If Sheet_TreeID_MardodShra <> 0 Then
                         TreeID_2.Text = Sheet_TreeID_MardodShra
-                        TreeName_2.Text = SilaInvoiceStartupCache.GetTreeName(OBJ.ToDec(TreeID_2.Text))
+                        TreeName_2.Text = VelratoInvoiceStartupCache.GetTreeName(OBJ.ToDec(TreeID_2.Text))
                     End If
                 End If
             End If
@@ -345,10 +345,10 @@ Partial Public Class FrmFatora
                     Dim restaurantDrawerId As Long = OBJ.ToDec(UserDr("KhazenaID"))
                     ' The drawer balance loads asynchronously only during the initial load when
                     ' the switch is on. Otherwise it is read here and shown to 3 decimals.
-                    If SilaStartupPerformanceSwitches.InvoiceRestaurantDrawerAsync AndAlso InvoiceInitialLoadPending Then
+                    If VelratoStartupPerformanceSwitches.InvoiceRestaurantDrawerAsync AndAlso InvoiceInitialLoadPending Then
                         RefreshOpeningRestaurantDrawerAsync(restaurantDrawerId)
                     Else
-                        Dim restaurantDrawerDt = SilaInvoiceStartupCache.GetTreeNameAndMelsavel(restaurantDrawerId)
+                        Dim restaurantDrawerDt = VelratoInvoiceStartupCache.GetTreeNameAndMelsavel(restaurantDrawerId)
                         If restaurantDrawerDt IsNot Nothing AndAlso restaurantDrawerDt.Rows.Count > 0 Then
                             Dim restaurantDrawerTree = restaurantDrawerDt.Rows(0)("TreeName")
                             Dim restaurantDrawerBalance = OBJ.ToDec(restaurantDrawerDt.Rows(0)("TreeMelsavel"), "n3")

@@ -41,7 +41,7 @@ Partial Public Class FrmFatora
         ' The guard is captured before the modal search opens and called again after it closes and
         ' just before the fields are written, so a pick is applied only while the guard still
         ' allows it for these watched editors.
-        Dim itemPickerNavigationAllowed = SilaItemPickerEditorSupport.CaptureSelectionGuard(
+        Dim itemPickerNavigationAllowed = VelratoItemPickerEditorSupport.CaptureSelectionGuard(
             EntajItemName,
             Function()
                 Return CanClearProductionItemPickerForNavigation(
@@ -232,7 +232,7 @@ Partial Public Class FrmFatora
     Public Sub BtnShorCut_Click(sender As Object, e As EventArgs) Handles BtnShorCut.Click
         ' The docked panel is used only when the switch is on, the service is ready and
         ' HomeAssistantConfigured returns false; otherwise the separate window opens.
-        If SilaStartupPerformanceSwitches.ItemShortcutPanel AndAlso SilaItemShortcutService.IsReady() AndAlso Not SilaItemShortcutService.HomeAssistantConfigured() Then
+        If VelratoStartupPerformanceSwitches.ItemShortcutPanel AndAlso SilaItemShortcutService.IsReady() AndAlso Not SilaItemShortcutService.HomeAssistantConfigured() Then
             ToggleItemShortcutPanel()
             Exit Sub
         End If

@@ -38,7 +38,7 @@ Partial Public Class FrmFatora
 
                 FatoraID.Text = id
 
-                Dim branchCondition As String = SilaBranchScope.DocumentCondition("a.BranchID")
+                Dim branchCondition As String = VelratoBranchScope.DocumentCondition("a.BranchID")
                 If Not IsNothing(UserDr) AndAlso SilaBranchSession.UserCostCentreFilter() <> 0 Then branchCondition &= " AND a.TreeCostID=" & SilaBranchSession.UserCostCentreFilter()
                 If Not IsNothing(UserDr) Then
                     If UserDr("ShowHideTree") = 0 Then
@@ -120,7 +120,7 @@ Partial Public Class FrmFatora
                     ' The timeout reason code becomes a TimeoutException, so the details form
                     ' can tell timeouts apart from other read failures.
                     Dim loadException As Exception = If(
-                        SilaFailureDiagnostics.KnownReasonCode(ERR) = "SILA_SQL_TIMEOUT",
+                        VelratoFailureDiagnostics.KnownReasonCode(ERR) = "SILA_SQL_TIMEOUT",
                         CType(New TimeoutException(ERR), Exception),
                         New InvalidOperationException(ERR))
                     FrmSilaErrorDetails.ShowFailure(
@@ -193,8 +193,8 @@ Partial Public Class FrmFatora
                         }
                         ' ContinueWith is given no scheduler, so ApplyPaymentPreference runs
                         ' on a pool thread. It receives UiOwner for any access to controls.
-                        Task.Run(New Func(Of SilaInvoicePaymentPreference)(AddressOf bg.ResolvePaymentPreference)) _
-                            .ContinueWith(New Action(Of Task(Of SilaInvoicePaymentPreference))(AddressOf bg.ApplyPaymentPreference))
+                        Task.Run(New Func(Of VelratoInvoicePaymentPreference)(AddressOf bg.ResolvePaymentPreference)) _
+                            .ContinueWith(New Action(Of Task(Of VelratoInvoicePaymentPreference))(AddressOf bg.ApplyPaymentPreference))
                     End If
                 End If
 
@@ -335,7 +335,7 @@ Partial Public Class FrmFatora
                     DonDocumentLable.Visible = False
                 ElseIf OBJ.ToDec(User, Nothing) <> 0 AndAlso
                        Not SilaPermissionEvaluator.CanExecuteDocument(FormType_Number,
-                                                                      SilaDocumentStateAction.EditActionFor(False,
+                                                                      VelratoDocumentStateAction.EditActionFor(False,
                                                                                                              OBJ.ToDec(DocumentWait.Text, Nothing)),
                                                                       True) Then
                     If OBJ.ToDec(User, Nothing) <> 0 Then

@@ -193,7 +193,7 @@ Partial Public Class FrmFatora
     ''' begin with " AND". Every clause added here does.
     ''' </summary>
     Private Function BuildFatoraNavigationFilterQuery() As String
-        Dim TempQuery As String = SilaBranchScope.DocumentCondition("BranchID")
+        Dim TempQuery As String = VelratoBranchScope.DocumentCondition("BranchID")
 
         If (FormType_Number <> 5 And FormType_Number <> 13) AndAlso Not IsNothing(UserDr) AndAlso Not SilaPermissionEvaluator.ShowsOtherUsersDocumentsForDocument(FormType_Number) Then
             If Sheet_Fatora_Resturant = 1 Then

@@ -28,7 +28,7 @@ Partial Public Class FrmFatora
             AndAlso invoice = CLng(OBJ.ToDec(FatoraID.Text)) _
             AndAlso sheet = CLng(DocumentType_Sheet) _
             AndAlso actor > 0 _
-            AndAlso actor = SilaWorkspaceAuthorizationService.CurrentUserNumber() _
+            AndAlso actor = VelratoWorkspaceAuthorizationService.CurrentUserNumber() _
             AndAlso CBool(FormType_Number = 14)
     End Function
 
@@ -77,7 +77,7 @@ Partial Public Class FrmFatora
                 DevExpress.XtraEditors.XtraMessageBox.Show(Me, "المسودة محفوظة ولم تُعتمد. لم يوجد مستخدم مخول لعرض هذه المذكرة لتكليفه بمراجعة بيانات الكلفة؛ لم يُرسل طلب مراجعة.", "تحتاج مراجعة محاسب", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Warning)
                 Return Nothing
             End If
-            Dim assignableDefault = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+            Dim assignableDefault = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
             ' The current user is preferred if they can review. Otherwise a sole recipient is
             ' taken, and only with several is the picker shown. A picker result of zero or less
             ' cancels.

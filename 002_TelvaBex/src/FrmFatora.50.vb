@@ -3,8 +3,8 @@ Partial Public Class FrmFatora
 
 
     Private Sub TreeName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles TreeName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ' The delete button clears the account as a Delete key would. The mark makes the Click
             ' event that follows skip reopening the picker.
             TreeName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
@@ -77,7 +77,7 @@ Partial Public Class FrmFatora
             End Select
             ' Parties are offered only when the link service is active and a customer or supplier
             ' hint is set.
-            TempFrmSearchTree.AllowParties = SilaPartyLinkService.Active() AndAlso TempFrmSearchTree.SubLedgerTypeHint <> ""
+            TempFrmSearchTree.AllowParties = VelratoPartyLinkService.Active() AndAlso TempFrmSearchTree.SubLedgerTypeHint <> ""
             ' The key is per form type, for example "FrmFatora|3|Tree", so each invoice type
             ' restores its own picker state.
             TempFrmSearchTree.RememberStateKey = "FrmFatora|" & FormType_Number & "|Tree"
@@ -86,9 +86,9 @@ Partial Public Class FrmFatora
             ' from the party and its control account. The name lookup expects a TblTree row for
             ' that ID; without one, the Catch ends the handler with nothing filled.
             If TempFrmSearchTree.TreeID = 0 AndAlso TempFrmSearchTree.SelectedPartyID > 0 AndAlso TempFrmSearchTree.SelectedControlTreeID > 0 Then
-                Dim PostingTreeID As Long = SilaPartyLinkService.ResolvePostingAccount(OBJ.SQLconn.ConnectionString, TempFrmSearchTree.SelectedPartyID, TempFrmSearchTree.SelectedControlTreeID, TempFrmSearchTree.SubLedgerTypeHint, SilaPartyLinkService.CurrentUserNumber())
+                Dim PostingTreeID As Long = VelratoPartyLinkService.ResolvePostingAccount(OBJ.SQLconn.ConnectionString, TempFrmSearchTree.SelectedPartyID, TempFrmSearchTree.SelectedControlTreeID, TempFrmSearchTree.SubLedgerTypeHint, VelratoPartyLinkService.CurrentUserNumber())
                 TempFrmSearchTree.TreeID = PostingTreeID
-                TempFrmSearchTree.TreeName = SilaPartyLinkService.AccountDisplayName(OBJ.SQLconn.ConnectionString, PostingTreeID, Convert.ToString(OBJ.GetDataTable("SELECT CONVERT(nvarchar(100),TreeNum)+N' - '+TreeName AS Name FROM TblTree WHERE TreeID=" & PostingTreeID).Rows(0).Item(0)))
+                TempFrmSearchTree.TreeName = VelratoPartyLinkService.AccountDisplayName(OBJ.SQLconn.ConnectionString, PostingTreeID, Convert.ToString(OBJ.GetDataTable("SELECT CONVERT(nvarchar(100),TreeNum)+N' - '+TreeName AS Name FROM TblTree WHERE TreeID=" & PostingTreeID).Rows(0).Item(0)))
             End If
             ' Cancelling, or picking nothing, leaves the fields untouched and logs no history.
             If TempFrmSearchTree.TreeID = 0 Then Exit Sub
@@ -175,7 +175,7 @@ Partial Public Class FrmFatora
     Private Sub TreeName_Click(sender As Object, e As EventArgs) Handles TreeName.Click
         ' This consumes the mark set by the delete button, so clearing the field does not also
         ' open the picker.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If TreeName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             TreeName_ButtonClick(Nothing, Nothing)
         End If
@@ -189,11 +189,11 @@ Partial Public Class FrmFatora
         ' A positive balance is shown in coral and a negative one in green. Zero passes gridColor,
         ' which still holds its default value here.
         If OBJ.ToDec(MyTxb.Text) > 0 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(MyTxb, Color.LightCoral)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(MyTxb, Color.LightCoral)
         ElseIf OBJ.ToDec(MyTxb.Text) < 0 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(MyTxb, Color.MediumSeaGreen)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(MyTxb, Color.MediumSeaGreen)
         Else
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(MyTxb, gridColor)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(MyTxb, gridColor)
         End If
         If OBJ.ToDec(MyTxb.Text) = 0 Then
             gridColor = MyTxb.BackColor
@@ -215,8 +215,8 @@ Partial Public Class FrmFatora
     End Sub
 
     Private Sub TreeName_Ma_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles TreeName_2.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeName_Ma_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -297,15 +297,15 @@ Partial Public Class FrmFatora
     End Sub
 
     Private Sub TreeName_Ma_Click(sender As Object, e As EventArgs) Handles TreeName_2.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If TreeName_2.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             TreeName_Ma_ButtonClick(Nothing, Nothing)
         End If
     End Sub
 
     Private Sub ProjectName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles ProjectName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ProjectName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If

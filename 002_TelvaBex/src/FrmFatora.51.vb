@@ -13,7 +13,7 @@ Partial Public Class FrmFatora
     ''' for other invoice types, when the cost does not grow, and on any exception.
     ''' </summary>
     Private Function ConfirmInvoiceProjectItemBudget() As Boolean
-        Dim itemId As Long = VelratoDimensionTags.ToId(ProjectItemID.Text)
+        Dim itemId As Long = SilaDimensionTags.ToId(ProjectItemID.Text)
         Dim invoiceType As Object = OBJ.ToDec(FormType_Number, Nothing)
 
         ' An item ID of 0 means no project item is attached. Only invoice types 1, 22 and 15 are
@@ -34,11 +34,11 @@ Partial Public Class FrmFatora
             ' Only the increase over what is already stored for this invoice is checked. For
             ' example, rows 10 x 5 and 20 x 2 give 90; with 60 persisted, 30 is checked, and with
             ' 100 persisted the result is -10 and no prompt appears.
-            invoiceTotal -= VelratoProjectItemService.PersistedInvoiceCost(connectionString, CLng(OBJ.ToDec(FatoraID.Text, Nothing)), CLng(OBJ.ToDec(DocumentType_Sheet, Nothing)), itemId)
+            invoiceTotal -= SilaProjectItemService.PersistedInvoiceCost(connectionString, CLng(OBJ.ToDec(FatoraID.Text, Nothing)), CLng(OBJ.ToDec(DocumentType_Sheet, Nothing)), itemId)
             ' A zero or negative increase never reaches the budget prompt.
             If invoiceTotal <= 0 Then Return True
 
-            Return VelratoDimensionUi.ConfirmProjectBudget(Me, VelratoProjectItemService.EvaluateInvoiceCost(connectionString, itemId, invoiceTotal), connectionString)
+            Return SilaDimensionUi.ConfirmProjectBudget(Me, SilaProjectItemService.EvaluateInvoiceCost(connectionString, itemId, invoiceTotal), connectionString)
         Catch
             Return True
         End Try
@@ -60,7 +60,7 @@ Partial Public Class FrmFatora
         ElseIf (e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete) AndAlso Not ProjectName.ReadOnly AndAlso ProjectName.Enabled Then
             ' Backspace or Delete clears the project and its item only while the box is editable
             ' and enabled. It marks the form as changed.
-            VelratoDimensionUi.ClearProject(ProjectID, ProjectName, ProjectItemID)
+            SilaDimensionUi.ClearProject(ProjectID, ProjectName, ProjectItemID)
             is_Dirty = True
         End If
 

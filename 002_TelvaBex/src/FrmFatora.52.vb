@@ -14,8 +14,8 @@ Partial Public Class FrmFatora
     Private Sub CurrName_ButtonClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles CurrName.ButtonClick
         ' The delete button goes through the Delete-key path so it obeys the same empty-grid rule.
         ' It is marked so the Click event that follows does not also open the search.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             CurrName_KeyDown(sender, New System.Windows.Forms.KeyEventArgs(System.Windows.Forms.Keys.Delete))
             Exit Sub
         End If
@@ -202,7 +202,7 @@ Partial Public Class FrmFatora
     Private Sub CurrName_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CurrName.Click
         ' Skips the Click that follows a delete-button press, which was already handled in
         ' ButtonClick.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If Not CurrName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then CurrName_ButtonClick(Nothing, Nothing)
 
     End Sub
@@ -230,9 +230,9 @@ Partial Public Class FrmFatora
         Try
             ' A currency other than the one in ProgDr("CurrID") gets a dark grey background.
             If OBJ.ToDec(CurrID.Text) <> ProgDr("CurrID") Then
-                SilaWorkspaceThemeHelper.ApplySemanticBackground(Me.CurrName, Color.DarkGray)
+                VelratoWorkspaceThemeHelper.ApplySemanticBackground(Me.CurrName, Color.DarkGray)
             Else
-                SilaWorkspaceThemeHelper.ApplySemanticBackground(Me.CurrName, _Color)
+                VelratoWorkspaceThemeHelper.ApplySemanticBackground(Me.CurrName, _Color)
 
 
             End If
@@ -290,7 +290,7 @@ Partial Public Class FrmFatora
     End Sub
 
     Private Sub StoreName_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles StoreName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If Not StoreName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then StoreName_ButtonClick(Nothing, Nothing)
     End Sub
 
@@ -319,7 +319,7 @@ Partial Public Class FrmFatora
     End Sub
 
     Private Sub EntajStoreName_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles EntajStoreName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If Not EntajStoreName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then EntajStoreName_ButtonClick(Nothing, Nothing)
     End Sub
 
@@ -331,8 +331,8 @@ Partial Public Class FrmFatora
     ''' hold one value.
     ''' </summary>
     Private Sub FromStoreName_ButtonClick(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles FromStoreName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             FromStoreName_KeyDown(sender, New System.Windows.Forms.KeyEventArgs(System.Windows.Forms.Keys.Delete))
             Exit Sub
         End If
@@ -403,7 +403,7 @@ Partial Public Class FrmFatora
     End Sub
 
     Private Sub FromStoreName_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles FromStoreName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If Not FromStoreName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then FromStoreName_ButtonClick(Nothing, Nothing)
     End Sub
 

@@ -239,7 +239,7 @@ Partial Public Class FrmFatora
             If Not OBJ.ToDec(GarmetraAmalID.Text) = 0 Then
                 Dim table As DataTable = OBJ.GetDataTable("SELECT * FROM TblGarmetraAmal WHERE GarmetraAmalID=" & OBJ.ToDec(GarmetraAmalID.Text) & " AND DocumentType=7777")
                 If Not IsNothing(table) AndAlso table.Rows.Count > 0 Then
-                    VelratoDimensionUi.FillProjectFromWorkOrder(table.Rows(0), ProjectID, ProjectName, ProjectItemID)
+                    SilaDimensionUi.FillProjectFromWorkOrder(table.Rows(0), ProjectID, ProjectName, ProjectItemID)
                     ' Document type 14 never touches the account. Other types fill it only when it
                     ' is still empty, so a chosen account is kept.
                     If DocumentType_Sheet <> 14 AndAlso OBJ.ToDec(TreeID.Text) = 0 Then

@@ -58,7 +58,7 @@ Partial Public Class FrmFatora
                 End If
             End If
 
-            Dim CustomerID As Long = VelratoPartyCardRouting.OpenCardOrParty(Me, "BarCustomer", OBJ.ToDec(Sheet_TreeID_FatoraTree), "")
+            Dim CustomerID As Long = SilaPartyCardRouting.OpenCardOrParty(Me, "BarCustomer", OBJ.ToDec(Sheet_TreeID_FatoraTree), "")
 
             ' A result of 0 ends the handler without touching the form or running the group
             ' lookup.
@@ -138,7 +138,7 @@ Partial Public Class FrmFatora
                 End If
             End If
 
-            Dim CustomerID As Long = VelratoPartyCardRouting.OpenCardOrParty(Me, "BarSupplier", OBJ.ToDec(Sheet_TreeID_FatoraTree), "")
+            Dim CustomerID As Long = SilaPartyCardRouting.OpenCardOrParty(Me, "BarSupplier", OBJ.ToDec(Sheet_TreeID_FatoraTree), "")
 
             If CustomerID = 0 Then Return
 
@@ -195,7 +195,7 @@ Partial Public Class FrmFatora
                 End If
             End If
 
-            Dim CustomerID As Long = VelratoPartyCardRouting.OpenCardOrParty(Me, "BarCustomer", OBJ.ToDec(Sheet_TreeID_FatoraTree), "")
+            Dim CustomerID As Long = SilaPartyCardRouting.OpenCardOrParty(Me, "BarCustomer", OBJ.ToDec(Sheet_TreeID_FatoraTree), "")
 
             If CustomerID = 0 Then Return
 
@@ -252,7 +252,7 @@ Partial Public Class FrmFatora
                 End If
             End If
 
-            Dim CustomerID As Long = VelratoPartyCardRouting.OpenCardOrParty(Me, "BarSupplier", OBJ.ToDec(Sheet_TreeID_FatoraTree), "")
+            Dim CustomerID As Long = SilaPartyCardRouting.OpenCardOrParty(Me, "BarSupplier", OBJ.ToDec(Sheet_TreeID_FatoraTree), "")
 
             If CustomerID = 0 Then Return
 
@@ -309,7 +309,7 @@ Partial Public Class FrmFatora
                 End If
             End If
 
-            Dim CustomerID As Long = VelratoPartyCardRouting.OpenCardOrParty(Me, "BarCustomer", OBJ.ToDec(Sheet_TreeID_FatoraTree), "")
+            Dim CustomerID As Long = SilaPartyCardRouting.OpenCardOrParty(Me, "BarCustomer", OBJ.ToDec(Sheet_TreeID_FatoraTree), "")
 
             If CustomerID = 0 Then Return
 
@@ -366,7 +366,7 @@ Partial Public Class FrmFatora
                 End If
             End If
 
-            Dim CustomerID As Long = VelratoPartyCardRouting.OpenCardOrParty(Me, "BarSupplier", OBJ.ToDec(Sheet_TreeID_FatoraTree), "")
+            Dim CustomerID As Long = SilaPartyCardRouting.OpenCardOrParty(Me, "BarSupplier", OBJ.ToDec(Sheet_TreeID_FatoraTree), "")
 
             If CustomerID = 0 Then Return
 

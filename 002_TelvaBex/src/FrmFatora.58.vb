@@ -201,7 +201,7 @@ Partial Public Class FrmFatora
             BtnSaveAsFinalFatora.Visible = False
         End If
 
-        SilaWorkspaceThemeHelper.ApplySemanticBackground(
+        VelratoWorkspaceThemeHelper.ApplySemanticBackground(
             FatoraType,
             If(FatoraType.SelectedIndex = 2, Color.LightBlue, Nothing))
     End Sub

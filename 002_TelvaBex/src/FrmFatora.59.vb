@@ -179,7 +179,7 @@ Partial Public Class FrmFatora
                     Dim acceptedBaseline As String = If(IsIntegratedExpenseDocument,
                         GetInvoiceDocumentSnapshot(OBJ.SQLconn.ConnectionString, OBJ.ToDec(FatoraID.Text), DocumentType_Sheet),
                         SilaInvoiceDocumentPostingService.CaptureSnapshot(OBJ.SQLconn.ConnectionString, OBJ.ToDec(FatoraID.Text), DocumentType_Sheet, FormType_Number))
-                    SilaInvoiceDocumentLifecycleService.RestoreAsDraft(
+                    VelratoInvoiceDocumentLifecycleService.RestoreAsDraft(
                         OBJ.SQLconn.ConnectionString,
                         OBJ.ToDec(FatoraID.Text),
                         DocumentType_Sheet,
@@ -213,7 +213,7 @@ Partial Public Class FrmFatora
         End If
         If Not IsNothing(UserDr) Then
             ' LockActionFor receives 1 for unlock and 0 for lock, matching the two message texts.
-            If Not DocumentLockAllowed(SilaDocumentStateAction.LockActionFor(If(Not IsNothing(e), 1, 0))) Then
+            If Not DocumentLockAllowed(VelratoDocumentStateAction.LockActionFor(If(Not IsNothing(e), 1, 0))) Then
                 XtraMessageBox.Show("عذرًا... لا تملك صلاحية «" & If(IsNothing(e), "قفل وفتح", "فتح القفل") & "» هذا النوع من المستندات.", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub
             End If

@@ -45,10 +45,10 @@ Partial Public Class FrmFatora
             .MinimizeBox = False
         }
             Dim tabs As New DevExpress.XtraTab.XtraTabControl With {.Dock = DockStyle.Fill}
-            Dim changesPage As New SilaManufacturingPreviewPage("cost")
-            Dim negativeBalancesPage As New SilaManufacturingPreviewPage("negative")
-            Dim journalPage As New SilaManufacturingPreviewPage("journal")
-            Dim allocationPage As New SilaManufacturingPreviewPage("allocation")
+            Dim changesPage As New VelratoManufacturingPreviewPage("cost")
+            Dim negativeBalancesPage As New VelratoManufacturingPreviewPage("negative")
+            Dim journalPage As New VelratoManufacturingPreviewPage("journal")
+            Dim allocationPage As New VelratoManufacturingPreviewPage("allocation")
             Dim suggestedWidth As Integer = dialog.Width
             ' Tabs appear in this list's order (cost, journal, allocation, negative balances), not
             ' in the order the pages were declared.
@@ -215,8 +215,8 @@ Partial Public Class FrmFatora
                 .RightToLeft = Windows.Forms.RightToLeft.Yes,
                 .FlowDirection = FlowDirection.LeftToRight
             }
-            Dim confirmButton As New SilaManufacturingDialogCommand("Confirm") With {.Name = "ConfirmManufacturingValuation"}
-            Dim cancelButton As New SilaManufacturingDialogCommand("Cancel") With {.Name = "CancelManufacturingValuation"}
+            Dim confirmButton As New VelratoManufacturingDialogCommand("Confirm") With {.Name = "ConfirmManufacturingValuation"}
+            Dim cancelButton As New VelratoManufacturingDialogCommand("Cancel") With {.Name = "CancelManufacturingValuation"}
             If readOnlyView Then
                 confirmButton.Text = "إغلاق"
                 confirmButton.AccessibleName = confirmButton.Text

@@ -82,7 +82,7 @@ Partial Public Class FrmFatora
                     XFRM.TempBarcode = TempItemBarcode
 
                     Dim TempTitel As String = ""
-                    Dim BrInfoTable As DataTable = SilaBranchInfoProvider.ReadInfo(BranchID.Text)
+                    Dim BrInfoTable As DataTable = VelratoBranchInfoProvider.ReadInfo(BranchID.Text)
                     If Not IsNothing(BrInfoTable) Then
                         If BrInfoTable.Rows.Count > 0 Then
                             TempTitel = BrInfoTable.Rows(0).Item("Titel").ToString
@@ -131,11 +131,11 @@ Partial Public Class FrmFatora
 
             Dim SheetTable As New DataTable
             If FormType_Number <> 0 Then
-                Dim _SheetCondition As String = SilaBranchScope.BookCondition("BranchID")
+                Dim _SheetCondition As String = VelratoBranchScope.BookCondition("BranchID")
                 If (OBJ.ToDec(User) <> 0) Then
                     _SheetCondition &= " AND SheetID IN (SELECT SheetID FROM TblGroupAndSheet WHERE GroupNo=(SELECT GroupNo FROM TblUser WHERE UserNo=" & User & "))"
                 End If
-                SheetTable = SilaReadOnlyDataLoader.GetCachedDataTable(
+                SheetTable = VelratoReadOnlyDataLoader.GetCachedDataTable(
                     "TblSheet.DocumentType|" & _DocumentType & "|" & _SheetCondition,
                     "SELECT * FROM TblSheet WHERE Del<>1 AND DocumentType=" & _DocumentType & _SheetCondition,
                     InvoiceMinimumRowHeight)
@@ -144,7 +144,7 @@ Partial Public Class FrmFatora
                     Exit Sub
                 ElseIf SheetTable.Rows.Count > 1 Then
                     Using FRM As New FrmSearch
-                        FRM.Query = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5 FROM TblSheet WHERE Del<>1 AND DocumentType=" & _DocumentType & _SheetCondition & SilaInvoiceStartupCache.BookOrderBy("BranchID", "SheetID")
+                        FRM.Query = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5 FROM TblSheet WHERE Del<>1 AND DocumentType=" & _DocumentType & _SheetCondition & VelratoInvoiceStartupCache.BookOrderBy("BranchID", "SheetID")
                         FRM.GridView1.Columns.ColumnByName("colName").Caption = "اسـم الدفتر"
                         FRM.Height = 400
                         FRM.Text = "الـرجـاء إخـتـيـار دفـتـر"
@@ -154,7 +154,7 @@ Partial Public Class FrmFatora
                         ReturenedSheetName = FRM.ReturnedName
                         ReturenedSheetNo = FRM.ReturnedCol5
                     End Using
-                    SheetTable = SilaReadOnlyDataLoader.GetCachedDataTable(
+                    SheetTable = VelratoReadOnlyDataLoader.GetCachedDataTable(
                         "TblSheet.SheetID|" & SheetNo,
                         "SELECT * FROM TblSheet WHERE Del<>1 AND SheetID=" & SheetNo,
                         InvoiceMinimumRowHeight)

@@ -28,7 +28,7 @@ Partial Public Class FrmFatora
         Dim TblFatoraNoNew As String = TblFatoraNo
         Dim ErrRow As String = ""
         Dim MyTreeCostID = OBJ.ToDec(TreeCostID.Text, Nothing)
-        Dim Qaid = VelratoDimensionTags.QaidFragment(ProjectID.Text, BranchID.Text, ProjectItemID.Text)
+        Dim Qaid = SilaDimensionTags.QaidFragment(ProjectID.Text, BranchID.Text, ProjectItemID.Text)
 
         Dim MyFatoraID As Long = 0
         Dim MyStoreID As Long = OBJ.ToDec(StoreID.Text, Nothing)

@@ -101,8 +101,8 @@ Partial Public Class FrmFatora
     ''' RoomName_Click, consumes it instead of reopening the room picker.
     ''' </summary>
     Private Sub RoomName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles RoomName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             RoomName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -231,7 +231,7 @@ Partial Public Class FrmFatora
         End If
     End Sub
     Private Sub RoomName_Click(sender As Object, e As EventArgs) Handles RoomName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Exit Sub
         End If
 

@@ -234,7 +234,7 @@ Partial Public Class FrmFatora
         Try
             ' No warning while the manufacturing batch UI is active and editable.
             If IsManufacturingBatchUiActive AndAlso ManufacturingBatchCanEdit() Then Return
-            SilaDocumentEditState.NotifyAttempt(Me)
+            VelratoDocumentEditState.NotifyAttempt(Me)
         Catch
             ' لا نكسر واجهة الإدخال بسبب فشل تحذيري
         End Try

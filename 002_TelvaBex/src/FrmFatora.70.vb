@@ -276,7 +276,7 @@ Partial Public Class FrmFatora
         If documentID <= 0 Then Exit Sub
         ' Pending edits are flushed before the stored level overwrites the editor.
         ClassificationEditor.FlushPending()
-        ClassificationEditor.Level = VelratoDocumentClassificationChange.ReadStoredLevel(New VelratoDocumentClassificationIdentity("invoice", documentID, OBJ.ToDec(DocumentType_Sheet)))
+        ClassificationEditor.Level = SilaDocumentClassificationChange.ReadStoredLevel(New VelratoDocumentClassificationIdentity("invoice", documentID, OBJ.ToDec(DocumentType_Sheet)))
     End Sub
 
     Private Sub AttachDocumentEditingState(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -294,8 +294,8 @@ Partial Public Class FrmFatora
                 End If
             End Sub,
             FatoraID, DocumentWait, DonDocumentLable)
-        VelratoDocumentActionVisuals.ApplyIcon(BtnFatoraDon, True, 22)
-        VelratoDocumentActionVisuals.ApplyIcon(BtnDocumentWait, False, 22)
+        SilaDocumentActionVisuals.ApplyIcon(BtnFatoraDon, True, 22)
+        SilaDocumentActionVisuals.ApplyIcon(BtnDocumentWait, False, 22)
         VelratoDocumentEditState.Attach(
             Me,
             Function() OBJ.ToDec(FatoraID.Text) > 0 AndAlso (OBJ.ToDec(DocumentWait.Text) <> 1 OrElse DonDocumentLable.Visible),

@@ -95,8 +95,8 @@ Partial Public Class FrmFatora
         ' table, the Hospital scope and the admission permission.
         If Not (Me.FormType_Number = 1 AndAlso Me.DocumentType_Sheet > 0 AndAlso
                 Me.DocumentType_Sheet = HospitalInpatientSettings.PharmacySheetID() AndAlso
-                SilaInpatientDispenseService.TableExists() AndAlso
-                SilaModuleAccessService.ScopeAvailable("Hospital") AndAlso
+                VelratoInpatientDispenseService.TableExists() AndAlso
+                VelratoModuleAccessService.ScopeAvailable("Hospital") AndAlso
                 SilaPermissionEvaluator.Evaluate("hospital.admission.access", False).ExecuteAllowed) Then
             XtraTabPageEwaaAdwiya.PageVisible = False
             Return

@@ -341,9 +341,9 @@ Partial Public Class FrmFatora
 
                 SetListButton(BtnOrderWfProduceList, "استلامات الإنتاج", snapshot.ProduceDocuments.Count)
 
-                Dim priceKey = VelratoOrderWorkflowHost.PermissionKey(snapshot.BookType, "price")
+                Dim priceKey = SilaOrderWorkflowHost.PermissionKey(snapshot.BookType, "price")
                 ' An empty permission key means this book type has no price action.
-                BtnOrderWfPrice.Visible = snapshot.NeedsPricing AndAlso priceKey <> String.Empty AndAlso VelratoOrderWorkflowHost.CanExecute(priceKey)
+                BtnOrderWfPrice.Visible = snapshot.NeedsPricing AndAlso priceKey <> String.Empty AndAlso SilaOrderWorkflowHost.CanExecute(priceKey)
                 BtnOrderWfCreateBill.Visible = isConfirmed AndAlso snapshot.RemainingToBill > 0D AndAlso OrderWfCanCreate(billType)
 
                 SetListButton(BtnOrderWfFulfilList, If(isPurchase, "الاستلامات", "التسليمات"), snapshot.FulfilDocuments.Count)
@@ -449,7 +449,7 @@ Partial Public Class FrmFatora
     End Function
 
     Private Function OrderWfCan(action As String) As Boolean
-        Return VelratoOrderWorkflowHost.CanExecute(VelratoOrderWorkflowHost.PermissionKey(OrderWfBookType, action))
+        Return SilaOrderWorkflowHost.CanExecute(SilaOrderWorkflowHost.PermissionKey(OrderWfBookType, action))
     End Function
 
     Private Shared Function OrderWfPermitPricesHidden(bookType As Integer) As Boolean
@@ -457,8 +457,8 @@ Partial Public Class FrmFatora
         ' the user lacks it.
         If bookType <> 15 AndAlso bookType <> 16 Then Return False
         If Not VelratoOrderWorkflowSettings.IsEnabled(Nothing) Then Return False
-        Dim showPriceKey = VelratoOrderWorkflowHost.PermissionKey(bookType, "showprice")
-        Return showPriceKey <> String.Empty AndAlso Not VelratoOrderWorkflowHost.CanExecute(showPriceKey)
+        Dim showPriceKey = SilaOrderWorkflowHost.PermissionKey(bookType, "showprice")
+        Return showPriceKey <> String.Empty AndAlso Not SilaOrderWorkflowHost.CanExecute(showPriceKey)
     End Function
 
 #End Region

@@ -29,7 +29,7 @@ Partial Public Class FrmFatora
         ' what stops that second pass from recursing.
         If Not BtnSaveAsFinalFatora.Visible Then Return
         If Not OrderWfActive() Then Return
-        If SilaOrderWorkflowChain.IsOrderType(_orderWfSnapshot.BookType) OrElse SilaOrderWorkflowChain.IsPredecessorType(_orderWfSnapshot.BookType) Then BtnSaveAsFinalFatora.Visible = False
+        If VelratoOrderWorkflowChain.IsOrderType(_orderWfSnapshot.BookType) OrElse VelratoOrderWorkflowChain.IsPredecessorType(_orderWfSnapshot.BookType) Then BtnSaveAsFinalFatora.Visible = False
     End Sub
 
     ''' <summary>The "why didn't this order get signed?" explanation shown before an extra receipt/delivery.</summary>
@@ -51,7 +51,7 @@ Partial Public Class FrmFatora
     ''' Returns True when the user confirms and proceeds.
     ''' </summary>
     Private Function ConfirmOrderWfExtraFulfil(ByVal snapshot As SilaOrderStripSnapshot, ByVal targetType As Integer) As Boolean
-        Dim purchase = SilaOrderWorkflowChain.IsPurchaseSide(snapshot.BookType)
+        Dim purchase = VelratoOrderWorkflowChain.IsPurchaseSide(snapshot.BookType)
         Dim orderPerm = SilaOrderWorkflowHost.PermissionKey(snapshot.BookType, "overdeliver")
         Dim targetPerm = SilaOrderWorkflowHost.PermissionKey(targetType, "overdeliver")
         ' Either book's over-delivery right is enough. An empty key here counts as not granted,
@@ -110,7 +110,7 @@ Partial Public Class FrmFatora
     Private Sub BtnOrderWfProduce_Click(sender As Object, e As EventArgs) Handles BtnOrderWfProduce.Click
         If _orderWfSnapshot Is Nothing OrElse Not _orderWfSnapshot.Active OrElse OrderWfDocument <= 0 Then Return
         Using dlg As New FrmOrderProduce(OrderWfSheet, OrderWfDocument)
-            SilaFormPlacement.CenterOnOwner(dlg, Me, False)
+            VelratoFormPlacement.CenterOnOwner(dlg, Me, False)
             dlg.ShowDialog(Me)
         End Using
         ' Queued whatever the dialog's outcome, since it may have changed the document.
@@ -121,7 +121,7 @@ Partial Public Class FrmFatora
     Private Sub BtnOrderWfPrice_Click(sender As Object, e As EventArgs) Handles BtnOrderWfPrice.Click
         If _orderWfSnapshot Is Nothing OrElse Not _orderWfSnapshot.Active OrElse OrderWfDocument <= 0 Then Return
         Using dlg As New FrmOrderPricing(OrderWfSheet, OrderWfDocument)
-            SilaFormPlacement.CenterOnOwner(dlg, Me, False)
+            VelratoFormPlacement.CenterOnOwner(dlg, Me, False)
             dlg.ShowDialog(Me)
         End Using
         QueueOrderWorkflowRefresh()
@@ -186,7 +186,7 @@ Partial Public Class FrmFatora
         Dim replaceOwner = ownerFatora IsNot Nothing AndAlso ownerFatora.Visible AndAlso
             Not ownerFatora.Modal AndAlso ownerFatora.TopLevel AndAlso
             ownerFatora.WindowState <> FormWindowState.Minimized
-        SilaFormPlacement.CenterOnOwner(f, TryCast(owner, Form), replaceOwner)
+        VelratoFormPlacement.CenterOnOwner(f, TryCast(owner, Form), replaceOwner)
         If ownerFatora IsNot Nothing Then
             ' Attached before Show so the owner's handler still runs if the child closes during
             ' its own load.
@@ -209,7 +209,7 @@ Partial Public Class FrmFatora
         If SilaBranchMode.IsBranchDatabase AndAlso SilaBranchMode.RefuseAction(Me) Then Return
         If OrderWfDocument <= 0 Then Return
         Using dlg As New FrmRfqCompare(OrderWfSheet, OrderWfDocument)
-            SilaFormPlacement.CenterOnOwner(dlg, Me, False)
+            VelratoFormPlacement.CenterOnOwner(dlg, Me, False)
             dlg.ShowDialog(Me)
             Dim made = dlg.CreatedOrders
             ' Only exactly one created order is opened automatically. With zero or several orders,
@@ -345,9 +345,9 @@ Partial Public Class FrmFatora
             If v > 0 Then
                 ' Gold while accumulating toward the ordered qty, green once the ordered qty is reached.
                 Dim baseC As Color = If((lp.Ordered > 0 AndAlso v >= lp.Ordered),
-                    SilaWorkspaceThemeHelper.SuccessColor, SilaWorkspaceThemeHelper.WarningColor)
-                e.Appearance.BackColor = SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor, baseC, 0.22F)
-                e.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetTextColor(e.Appearance.BackColor)
+                    VelratoWorkspaceThemeHelper.SuccessColor, VelratoWorkspaceThemeHelper.WarningColor)
+                e.Appearance.BackColor = VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, baseC, 0.22F)
+                e.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetTextColor(e.Appearance.BackColor)
                 ' Replaces the contrast colour from the line above only when the ordered quantity
                 ' is exceeded.
                 If lp.Ordered > 0 AndAlso v > lp.Ordered Then e.Appearance.ForeColor = DevExpress.LookAndFeel.DXSkinColors.ForeColors.Warning
@@ -362,9 +362,9 @@ Partial Public Class FrmFatora
         ' cell.
         If (e.Column Is colCurrSar AndAlso _orderWfPriceVariance.Contains(itemId)) OrElse
            (e.Column Is colFatoraKmia AndAlso _orderWfQtyVariance.Contains(itemId)) Then
-            e.Appearance.BackColor = SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor,
-                                                                    SilaWorkspaceThemeHelper.DangerColor, 0.28F)
-            e.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetTextColor(e.Appearance.BackColor)
+            e.Appearance.BackColor = VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor,
+                                                                    VelratoWorkspaceThemeHelper.DangerColor, 0.28F)
+            e.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetTextColor(e.Appearance.BackColor)
         End If
     End Sub
 

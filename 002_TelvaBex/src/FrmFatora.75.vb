@@ -32,7 +32,7 @@ Partial Public Class FrmFatora
                 Try
                     ' The path returned by ExportInvoice replaces the chosen one and is the one
                     ' reported.
-                    path = SilaDocumentExchange.ExportInvoice(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(FatoraID.Text, Nothing)), CLng(OBJ.ToDec(DocumentType_Sheet, Nothing)), path)
+                    path = VelratoDocumentExchange.ExportInvoice(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(FatoraID.Text, Nothing)), CLng(OBJ.ToDec(DocumentType_Sheet, Nothing)), path)
                     SetUserHistory(0, 0, "تصدير إلى سيلا", "تصدير [ " & LblTitel.Text & " " & (If(DocumentNo.Text.Trim <> "", DocumentNo.Text.Trim, FatoraID.Text.Trim)) & " ] إلى ملف إكسل عند الساعة: " & Now)
                     ReportSilaExport(path, TryCast(sender, IWin32Window))
                 Catch ex As InvalidOperationException
@@ -55,7 +55,7 @@ Partial Public Class FrmFatora
 
 
     Private Function ReadStoreOrderStatus() As String
-        If Not SilaStoreAvailability.IsAvailable Then Return Nothing
+        If Not VelratoStoreAvailability.IsAvailable Then Return Nothing
         Dim invoice = CLng(OBJ.ToDec(FatoraID.Text, Nothing))
         Return ReadStoreOrderStatusFor(invoice, DocumentType_Sheet, SilaStoreDesktop.Repository)
     End Function
@@ -75,7 +75,7 @@ Partial Public Class FrmFatora
         ' The button stays hidden unless the store is available, this sheet type carries store
         ' orders, and the permission check inside TryAction completes and grants it.
         BtnStoreOrders.Visible = False ' يبدأ محجوبا ولا يُكشف إلا بالصلاحية
-        If SilaStoreAvailability.IsAvailable AndAlso StoreOrdersApplyToThisDocument() Then
+        If VelratoStoreAvailability.IsAvailable AndAlso StoreOrdersApplyToThisDocument() Then
             SilaStoreDesktop.TryAction(
              Sub()
                  BtnStoreOrders.Visible = SilaStoreDesktop.Repository.Can("ChStoreOrders")
@@ -94,7 +94,7 @@ Partial Public Class FrmFatora
     End Function
 
     Private Sub StoreOrdersClick(sender As Object, e As EventArgs) Handles BtnStoreOrders.Click
-        If Not SilaStoreAvailability.IsAvailable Then Return
+        If Not VelratoStoreAvailability.IsAvailable Then Return
         SilaStoreDesktop.TryAction(
           Sub()
               Dim repo = SilaStoreDesktop.Repository
@@ -116,7 +116,7 @@ Partial Public Class FrmFatora
     ''' not ready, or no row matches.
     ''' </summary>
     Private Function StoreRequest() As Guid?
-        If Not SilaStoreAvailability.IsAvailable Then Return Nothing
+        If Not VelratoStoreAvailability.IsAvailable Then Return Nothing
         Using conn = SilaStoreDesktop.Repository.Open()
             If Not VelratoStoreRepository.Ready(conn) Then Return Nothing
             Dim value = VelratoStoreRepository.Scalar(conn, Nothing,
@@ -309,11 +309,11 @@ Partial Public Class FrmFatora
         ''' Finally even when work throws.
         ''' </summary>
         Public Function Run(Of T)(work As Func(Of T)) As T
-            SilaValuationProgress.Current = Me
+            VelratoValuationProgress.Current = Me
             Try
                 Return work()
             Finally
-                SilaValuationProgress.Current = Nothing
+                VelratoValuationProgress.Current = Nothing
             End Try
         End Function
 
@@ -384,7 +384,7 @@ Partial Public Class FrmFatora
             Catch ex As Exception
                 ' A failure is recorded and the message passes on, so a fault in note handling
                 ' never breaks the application message loop.
-                SilaFailureDiagnostics.Capture(ex, "FrmFatora.EntryKeyNoteFilter", "", Nothing)
+                VelratoFailureDiagnostics.Capture(ex, "FrmFatora.EntryKeyNoteFilter", "", Nothing)
             End Try
             Return False
         End Function

@@ -26,7 +26,7 @@ Partial Public Class FrmFatora
         _expenseMode.Properties.Items.AddRange(New Object() {"حسب قيمة الأصناف", "حسب الكمية الأساسية", "حسب نسب التكلفة"})
         _expenseMode.SelectedIndex = 0
         AddHandler _expenseMode.SelectedIndexChanged, AddressOf ExpenseAllocationModeChanged
-        _expenseEntry = New VelratoInvoiceExpenseGridUi(_expenseConnection, False, False) With {.Dock = DockStyle.Fill}
+        _expenseEntry = New SilaInvoiceExpenseGridUi(_expenseConnection, False, False) With {.Dock = DockStyle.Fill}
         _expenseEntry.MutationAllowed = AddressOf InvoiceExpenseCanEdit
         _expenseEntry.MutationDeniedReason = AddressOf InvoiceExpenseEditBlockedReason
         AddHandler _expenseEntry.ExpensesChanged, AddressOf InvoiceExpenseChanged
@@ -51,7 +51,7 @@ Partial Public Class FrmFatora
         AddHandler GridView1.DoubleClick, AddressOf InvoiceAllocationPercentDoubleClick
         InitializeInvoiceExpensePresentation()
         ApplyInvoiceExpenseUiState()
-        VelratoScreenLayoutMenuHelper.AttachLateInvoiceLayoutPage(Me, _expensePage)
+        SilaScreenLayoutMenuHelper.AttachLateInvoiceLayoutPage(Me, _expensePage)
     End Sub
 
     Private Function AddInvoiceExpenseColumn(ByVal field As String, ByVal caption As String, ByVal format As String) As DevExpress.XtraGrid.Columns.GridColumn
@@ -232,7 +232,7 @@ Partial Public Class FrmFatora
             Try
                 ' The loaded lines are kept, through CloneLine, as a separate expected baseline
                 ' next to the lines bound to the grid.
-                _expenseExpected = expected.Select(Function(line As VelratoInvoiceExpenseLine) VelratoInvoiceExpenseGridUi.CloneLine(line)).ToList()
+                _expenseExpected = expected.Select(Function(line As VelratoInvoiceExpenseLine) SilaInvoiceExpenseGridUi.CloneLine(line)).ToList()
                 _expenseEntry.SetConnectionContext(connection)
                 _expenseEntry.BindLines(expected)
                 ' The legacy total sums BaseAmount of posted sources only, while the source count

@@ -62,8 +62,8 @@ Partial Public Class FrmFatora
     Private Async Function MergeNewManufacturingTemplateExpensesAsync(version As Integer, connection As String, invoice As Long, sheet As Long) As Task
 
         If Not HasPendingInvoiceExpenseEdits OrElse Not InvoiceExpenseSnapshotReady Then Return
-        Dim uiValues As List(Of VelratoInvoiceExpenseLine) = _expenseEntry.CommitLines().Select(Function(line) VelratoInvoiceExpenseGridUi.CloneLine(line)).ToList()
-        Dim dbBaseline As List(Of VelratoInvoiceExpenseLine) = _expenseExpected.Select(Function(line) VelratoInvoiceExpenseGridUi.CloneLine(line)).ToList()
+        Dim uiValues As List(Of VelratoInvoiceExpenseLine) = _expenseEntry.CommitLines().Select(Function(line) SilaInvoiceExpenseGridUi.CloneLine(line)).ToList()
+        Dim dbBaseline As List(Of VelratoInvoiceExpenseLine) = _expenseExpected.Select(Function(line) SilaInvoiceExpenseGridUi.CloneLine(line)).ToList()
         Dim databaseRows As List(Of VelratoInvoiceExpenseLine) = Await Task.Run(Function() GetInvoiceExpenseLines(connection, invoice))
         If Not ManufacturingBatchContextCurrent(version, connection, invoice, sheet) OrElse Not InvoiceExpenseSnapshotReady Then Return
         ' Throws if the database returns the same ExpenseID twice.
@@ -90,11 +90,11 @@ Partial Public Class FrmFatora
         ' The flag stays set only while rebinding, and Finally clears it even if binding throws.
         _expenseUpdating = True
         Try
-            uiValues.AddRange(merged.Select(Function(line) VelratoInvoiceExpenseGridUi.CloneLine(line)))
+            uiValues.AddRange(merged.Select(Function(line) SilaInvoiceExpenseGridUi.CloneLine(line)))
             _expenseEntry.BindLines(uiValues)
             ' The database rows become the new baseline, so the next merge checks row versions
             ' against these.
-            _expenseExpected = databaseRows.Select(Function(line) VelratoInvoiceExpenseGridUi.CloneLine(line)).ToList()
+            _expenseExpected = databaseRows.Select(Function(line) SilaInvoiceExpenseGridUi.CloneLine(line)).ToList()
         Finally
             _expenseUpdating = False
         End Try

@@ -32,7 +32,7 @@ Partial Public Class FrmFatora
 
         ' Current user number 0 passes even if the evaluator refuses.
         If Not SilaPermissionEvaluator.CanExecuteLegacyField("ChangeStore", False) AndAlso
-           SilaWorkspaceAuthorizationService.CurrentUserNumber() <> 0 Then
+           VelratoWorkspaceAuthorizationService.CurrentUserNumber() <> 0 Then
             XtraMessageBox.Show(Me, "ليس لديك صلاحية تغيير مخزن الخامة.", "خامات التصنيع", MessageBoxButtons.OK,
                                 MessageBoxIcon.Information)
             Exit Function

@@ -60,7 +60,7 @@ Partial Public Class FrmFatora
             _manufacturingRevisionConnection = connection
             Try
                 result = Await Task.Run(Function() ConnControl.RevisionManufacturingBatch(OBJ.SQLconn, invoice, snapshot, preview))
-            Catch ex As VelratoManufacturingRevisionUnknownException
+            Catch ex As SilaManufacturingRevisionUnknownException
                 ' This flag keeps later calls off the create path until a lookup settles the
                 ' outcome.
                 _manufacturingRevisionUnknown = True

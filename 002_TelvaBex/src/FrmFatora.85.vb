@@ -30,9 +30,9 @@ Partial Public Class FrmFatora
             Return False
         End If
 
-        Dim printData As SilaManufacturingPrintData
+        Dim printData As VelratoManufacturingPrintData
         Try
-            printData = Await SilaManufacturingPrintData.LoadAsync(receiptId, documentType, readContext.Journal.ConnectionString)
+            printData = Await VelratoManufacturingPrintData.LoadAsync(receiptId, documentType, readContext.Journal.ConnectionString)
 
         Catch ex As Exception
             ' A load failure shows the innermost exception message and aborts the print.
@@ -94,9 +94,9 @@ Partial Public Class FrmFatora
             End Select
         End If
 
-        Dim productsMaterialsTotal = SilaManufacturingPrintData.SumColumn(printData.Products, "MaterialCost")
-        Dim productsExpensesTotal = SilaManufacturingPrintData.SumColumn(printData.Products, "ExpenseAllocated")
-        Dim productsGrandTotal = SilaManufacturingPrintData.SumColumn(printData.Products, "TotalCost")
+        Dim productsMaterialsTotal = VelratoManufacturingPrintData.SumColumn(printData.Products, "MaterialCost")
+        Dim productsExpensesTotal = VelratoManufacturingPrintData.SumColumn(printData.Products, "ExpenseAllocated")
+        Dim productsGrandTotal = VelratoManufacturingPrintData.SumColumn(printData.Products, "TotalCost")
         Dim currencyLabel = Convert.ToString(dr("CurrName"))
         Dim grossTotal = Convert.ToDecimal(dr("CurrFatoraTotal"))
         Dim discountTotal = Convert.ToDecimal(dr("CurrFatoraAlkhasm"))
@@ -108,7 +108,7 @@ Partial Public Class FrmFatora
         Report.Parameters.Item("ProductsMaterialsTotal").Value = productsMaterialsTotal.ToString("n3")
         Report.Parameters.Item("ProductsExpensesTotal").Value = productsExpensesTotal.ToString("n3")
         Report.Parameters.Item("ProductsGrandTotal").Value = productsGrandTotal.ToString("n3")
-        Report.Parameters.Item("ExpensesTotal").Value = SilaManufacturingPrintData.SumColumn(printData.Expenses, "Amount").ToString("n3")
+        Report.Parameters.Item("ExpensesTotal").Value = VelratoManufacturingPrintData.SumColumn(printData.Expenses, "Amount").ToString("n3")
 
         Report.Parameters.Item("RawNet").Value = netPayable.ToString("n3") & " " & currencyLabel
         Report.Parameters.Item("RawDiscountNote").Value = If(discountTotal <> 0,
@@ -120,28 +120,28 @@ Partial Public Class FrmFatora
         ' Receipt notes always hide prices, whatever the user's cost rights.
         If receiptNote OrElse Not ManufacturingBatchCanSeeCosts() Then
             Report.HidePrices()
-            SilaNumberOutputOnly.SuppressAliases(printData.Products, {"__Number_UnitCost"})
+            VelratoNumberOutputOnly.SuppressAliases(printData.Products, {"__Number_UnitCost"})
         End If
         If a5 Then Report.PaperKind = DevExpress.Drawing.Printing.DXPaperKind.A5
 
         Dim printNumberFormat = VelratoNumberFormat.Capture(readContext.Journal.ConnectionString)
         ' Each call receives the "n3" text set earlier as its last argument, so those earlier
         ' assignments must run first.
-        Report.Parameters.Item("ProductsMaterialsTotal").Value = SilaNumberOutputOnly.Text(
+        Report.Parameters.Item("ProductsMaterialsTotal").Value = VelratoNumberOutputOnly.Text(
             printNumberFormat, VelratoNumberKind.Amount, productsMaterialsTotal, Report.Parameters.Item("ProductsMaterialsTotal").Value)
-        Report.Parameters.Item("ProductsExpensesTotal").Value = SilaNumberOutputOnly.Text(
+        Report.Parameters.Item("ProductsExpensesTotal").Value = VelratoNumberOutputOnly.Text(
             printNumberFormat, VelratoNumberKind.Amount, productsExpensesTotal, Report.Parameters.Item("ProductsExpensesTotal").Value)
-        Report.Parameters.Item("ProductsGrandTotal").Value = SilaNumberOutputOnly.Text(
+        Report.Parameters.Item("ProductsGrandTotal").Value = VelratoNumberOutputOnly.Text(
             printNumberFormat, VelratoNumberKind.Amount, productsGrandTotal, Report.Parameters.Item("ProductsGrandTotal").Value)
-        Dim expensesTotal = SilaManufacturingPrintData.SumColumn(printData.Expenses, "Amount")
-        Report.Parameters.Item("ExpensesTotal").Value = SilaNumberOutputOnly.Text(
+        Dim expensesTotal = VelratoManufacturingPrintData.SumColumn(printData.Expenses, "Amount")
+        Report.Parameters.Item("ExpensesTotal").Value = VelratoNumberOutputOnly.Text(
             printNumberFormat, VelratoNumberKind.Amount, expensesTotal, Report.Parameters.Item("ExpensesTotal").Value)
         ' Net, discount note and amount in words are rebuilt only when an amount format override
         ' exists. Otherwise the "n3" text set above stays.
         If printNumberFormat.GetOverride(VelratoNumberKind.Amount).HasValue Then
-            Report.Parameters.Item("RawNet").Value = SilaNumberOutputOnly.Text(printNumberFormat, VelratoNumberKind.Amount, netPayable, "") & " " & currencyLabel
+            Report.Parameters.Item("RawNet").Value = VelratoNumberOutputOnly.Text(printNumberFormat, VelratoNumberKind.Amount, netPayable, "") & " " & currencyLabel
             If discountTotal <> 0 Then
-                Report.Parameters.Item("RawDiscountNote").Value = " (الإجمالي " & SilaNumberOutputOnly.Text(printNumberFormat, VelratoNumberKind.Amount, grossTotal, "") & " - الخصم " & SilaNumberOutputOnly.Text(printNumberFormat, VelratoNumberKind.Amount, discountTotal, "") & ")"
+                Report.Parameters.Item("RawDiscountNote").Value = " (الإجمالي " & VelratoNumberOutputOnly.Text(printNumberFormat, VelratoNumberKind.Amount, grossTotal, "") & " - الخصم " & VelratoNumberOutputOnly.Text(printNumberFormat, VelratoNumberKind.Amount, discountTotal, "") & ")"
             End If
             Report.Parameters.Item("CharTotal").Value =
                 SilaNumberDisplayHooks.AmountWords(printNumberFormat, productsGrandTotal,
@@ -243,7 +243,7 @@ Partial Public Class FrmFatora
                             form.TempBarcode = Convert.ToString(OBJ.GetValue("SELECT ItemBarcode FROM dbo.TblItem WHERE ItemID=" & itemId.ToString(System.Globalization.CultureInfo.InvariantCulture), "ItemBarcode"))
                             form.TempText1 = itemName
 
-                            Dim BranchInfo As DataTable = SilaBranchInfoProvider.ReadInfo(BranchID.Text)
+                            Dim BranchInfo As DataTable = VelratoBranchInfoProvider.ReadInfo(BranchID.Text)
 
                             If BranchInfo IsNot Nothing AndAlso BranchInfo.Rows.Count > 0 Then
                                 form.TempTitel = Convert.ToString(BranchInfo.Rows(0)("Titel"))

@@ -27,7 +27,7 @@ Partial Public Class FrmFatora
 
             If Not Await WaitPendingInvoicePostingAsync("تفاصيل الرخام") Then Return
             runOnInvoiceGuard()
-            Dim invoiceCatalog As VelratoMarbleCatalog = Await VelratoMarbleCatalogCache.LoadAsync(connectionString, VelratoMarbleRuntime.CatalogVersion(connectionString), Function() invoiceFactoryService.LoadCatalog())
+            Dim invoiceCatalog As VelratoMarbleCatalog = Await SilaMarbleCatalogCache.LoadAsync(connectionString, SilaMarbleRuntime.CatalogVersion(connectionString), Function() invoiceFactoryService.LoadCatalog())
             Dim directServiceID As Long = TelvaBexModule.OBJ.ToDec(line("ItemID"), Nothing)
             Dim directServiceRelation As Boolean = line.Table.Columns.Contains("ExpenseItemType") AndAlso TelvaBexModule.OBJ.ToDec(line("ExpenseItemType"), Nothing) = 1D
             Dim directServiceMode As Object = directServiceRelation
@@ -107,9 +107,9 @@ Partial Public Class FrmFatora
                             .RowNumber = If(selectedGridLine.Table.Columns.Contains("GridIndex"), CInt(TelvaBexModule.OBJ.ToDec(selectedGridLine("GridIndex"), Nothing)), representativeLines.Count + 1)
                         })
                     Next
-                    editor.ConfigureLines(representativeLines, directServiceLineID, editorCatalog, VelratoMarbleRuntime.CanViewWages())
+                    editor.ConfigureLines(representativeLines, directServiceLineID, editorCatalog, SilaMarbleRuntime.CanViewWages())
                 Else
-                    editor.Configure(directResult, editorCatalog, VelratoMarbleRuntime.CanViewWages(), If(line.Table.Columns.Contains("ItemName") AndAlso Not line.IsNull("ItemName"), Convert.ToString(line("ItemName")).Trim(), ""))
+                    editor.Configure(directResult, editorCatalog, SilaMarbleRuntime.CanViewWages(), If(line.Table.Columns.Contains("ItemName") AndAlso Not line.IsNull("ItemName"), Convert.ToString(line("ItemName")).Trim(), ""))
                 End If
                 editor.ConfigureCut(parentCutWageOptions)
                 If CBool(addNew) Then

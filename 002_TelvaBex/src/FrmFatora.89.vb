@@ -47,7 +47,7 @@ Partial Public Class FrmFatora
         If _entryBarcodeReadId = forItemNo Then Return
         _entryBarcodeReadId = forItemNo
         Try
-            Dim bcObj As Object = Await SilaReadOnlyDataLoader.ExecuteScalarAsync(
+            Dim bcObj As Object = Await VelratoReadOnlyDataLoader.ExecuteScalarAsync(
                 "SELECT DefultItemBarcode FROM TblItem WHERE ItemID=" & forItemNo.ToString(Globalization.CultureInfo.InvariantCulture), 15, Nothing)
             ' The form may close while the query is awaited, so nothing is written after that.
             If Me.IsDisposed OrElse Me.Disposing Then Return
@@ -67,8 +67,8 @@ Partial Public Class FrmFatora
     ' then clears HasMarbleDetails.
     Private Async Function ClearMarbleLinesAsync(invoice As Long, sheet As Long) As Task(Of String)
         Dim connectionString As String = TelvaBexModule.OBJ.SQLconn.ConnectionString
-        Dim userNumber As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
-        Dim service As New SilaMarbleFactoryService(connectionString, userNumber, MarbleCompanyGuard(connectionString, userNumber, SilaWorkspaceAuthorizationService.CurrentScopeIdentity()))
+        Dim userNumber As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim service As New SilaMarbleFactoryService(connectionString, userNumber, MarbleCompanyGuard(connectionString, userNumber, VelratoWorkspaceAuthorizationService.CurrentScopeIdentity()))
         Try
             Await Task.Run(Sub() service.ClearMarbleLines(invoice, sheet))
             ' The header flag is reset only when the cleared invoice and sheet are the ones on
@@ -97,7 +97,7 @@ Partial Public Class FrmFatora
             End SyncLock
 
             Dim outcomeText = ApproveNoWaitOutcomeText(completed)
-            SilaInvoiceApprovalLedger.Complete(entry, outcomeText)
+            VelratoInvoiceApprovalLedger.Complete(entry, outcomeText)
             Dim elapsedMs = ApproveNoWaitElapsedMs(entry.QueuedStamp)
             ' An empty outcome text means the posting succeeded. Any text is the failure message.
             If outcomeText.Length = 0 Then
@@ -109,7 +109,7 @@ Partial Public Class FrmFatora
                 FrmApprovalAlert.ShowFailureAlert()
             End If
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "FrmFatora.OnApproveNoWaitPostingCompleted", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "FrmFatora.OnApproveNoWaitPostingCompleted", "", Nothing)
             FrmApprovalAlert.ShowFailureAlert()
         End Try
     End Sub
@@ -193,7 +193,7 @@ Partial Public Class FrmFatora
                 TreeMelsavel.Text = If(result.IsComplete, result.Amount.Value.ToString("n3"), "")
             End Using
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "Invoice.BranchBalanceDisplay", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "Invoice.BranchBalanceDisplay", "", Nothing)
             ' Only the newest refresh may mark the balance unavailable.
             If Not Me.IsDisposed AndAlso refreshVersion = _branchBalanceRefreshVersion Then
                 TreeMelsavel.Properties.NullValuePrompt = "الرصيد غير متاح"

@@ -123,7 +123,7 @@ Partial Public Class FrmFatora
             ' leaving the displayed total unchanged.
             currentLineExpenses = SilaInvoiceExpenseService.SumExpenseLines(_expenseEntry.CommitLines())
         Catch ex As Exception
-            _expenseStatus.Text = SilaFailureDiagnostics.CustomerFailureMessage(
+            _expenseStatus.Text = VelratoFailureDiagnostics.CustomerFailureMessage(
                 ex, "FrmFatora.RefreshExpenseTotalsAndAllocation", ex.Message)
             SetInvoiceExpensePreviewError(ex.Message)
             Exit Sub
@@ -226,7 +226,7 @@ Partial Public Class FrmFatora
             End If
         Catch ex As Exception
             _expenseStatus.Text =
-                SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmFatora.RefreshExpenseTotalsAndAllocation", "معاينة التوزيع: " & ex.Message)
+                VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmFatora.RefreshExpenseTotalsAndAllocation", "معاينة التوزيع: " & ex.Message)
             SetInvoiceExpensePreviewError(_expenseStatus.Text)
         End Try
     End Sub

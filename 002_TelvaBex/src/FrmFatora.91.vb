@@ -66,7 +66,7 @@ Partial Public Class FrmFatora
         Dim inputBlock As New InvoiceInputBlock(Me)
         _activeInputBlock = inputBlock
         ' Capture native item keystrokes only when the dedicated live-entry setting is active.
-        _liveEntryCapture = SilaStartupPerformanceSwitches.EntryQueueAll AndAlso Sheet_ChFatoraLiveEnter = 1
+        _liveEntryCapture = VelratoStartupPerformanceSwitches.EntryQueueAll AndAlso Sheet_ChFatoraLiveEnter = 1
         Dim userEntryTask As Task = Nothing
 
         _itemEntryDispatchActive = True
@@ -219,7 +219,7 @@ Partial Public Class FrmFatora
             End If
             Await BtnSearchItemCoreAsync(True)
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "FrmFatora.OpenItemPickerAfterEntry", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "FrmFatora.OpenItemPickerAfterEntry", "", Nothing)
         Finally
             ' If the picker has not consumed this request yet, clear it so
             ' disposal cannot leak invoice text.

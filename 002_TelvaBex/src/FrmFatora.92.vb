@@ -49,9 +49,9 @@ Partial Public Class FrmFatora
                 Try
                     Dim table As DataTable
                     If parameters Is Nothing Then
-                        table = Await SilaReadOnlyDataLoader.ExecuteCapturedDataTableAsync(queryString, connectionContext, InvoiceMinimumRowHeight, cancellation)
+                        table = Await VelratoReadOnlyDataLoader.ExecuteCapturedDataTableAsync(queryString, connectionContext, InvoiceMinimumRowHeight, cancellation)
                     Else
-                        table = Await SilaReadOnlyDataLoader.ExecuteCapturedParameterizedDataTableAsync(queryString, connectionContext, parameters, InvoiceMinimumRowHeight, cancellation)
+                        table = Await VelratoReadOnlyDataLoader.ExecuteCapturedParameterizedDataTableAsync(queryString, connectionContext, parameters, InvoiceMinimumRowHeight, cancellation)
                     End If
                     EnsureInvoiceEntryCompanyCurrent()
                     ' This is checked again after the await because the company can change between
@@ -151,7 +151,7 @@ Partial Public Class FrmFatora
             ' Failures of a superseded read are neither shown nor reported.
             If IsCurrentInvoiceExpenseRead(readVersion, invoice, sheet, connection, readFormType) Then
                 _expenseReadFailed = True
-                _expenseStatus.Text = SilaFailureDiagnostics.CustomerFailureMessage(
+                _expenseStatus.Text = VelratoFailureDiagnostics.CustomerFailureMessage(
                     ex,
                     "FrmFatora.RefreshInvoiceExpenseUiAsync",
                     "تعذر قراءة المصروفات: " & ex.Message)

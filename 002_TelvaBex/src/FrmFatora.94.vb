@@ -39,7 +39,7 @@ Partial Public Class FrmFatora
         ' This fills validationParameters and validationTableCount, which are sent with the SQL.
         Dim validationSql = authority.HeaderWriteReadsSql(userNo, validationParameters, validationTableCount)
 
-        Dim submission = New VelratoInvoiceLineEntryRequest() With {
+        Dim submission = New SilaInvoiceLineEntryRequest() With {
         .Invoice = invoice,
         .Sheet = sheet,
         .LineFields = fields,
@@ -61,7 +61,7 @@ Partial Public Class FrmFatora
         Dim trace = Stopwatch.StartNew()
         Try
             session = Await OBJ.BeginInvoiceLineEntryAsync(submission)
-        Catch blocked As VelratoInvoiceLineEntryNotEligibleException
+        Catch blocked As SilaInvoiceLineEntryNotEligibleException
             Return Nothing
         Catch ex As Exception
             Return ex.GetBaseException.Message
@@ -125,7 +125,7 @@ Partial Public Class FrmFatora
         Dim validationTableCount As Integer
         Dim validationSql = authority.HeaderWriteReadsSql(userNo, validationParameters, validationTableCount)
 
-        Dim submission = New VelratoInvoiceLineEntryRequest() With {
+        Dim submission = New SilaInvoiceLineEntryRequest() With {
             .Invoice = invoice,
             .Sheet = sheet,
             .MutationStatements = mutations,
@@ -147,7 +147,7 @@ Partial Public Class FrmFatora
         Dim trace = Stopwatch.StartNew()
         Try
             session = Await OBJ.BeginInvoiceLineEntryAsync(submission)
-        Catch blocked As VelratoInvoiceLineEntryNotEligibleException
+        Catch blocked As SilaInvoiceLineEntryNotEligibleException
             Return Nothing
         Catch ex As Exception
             Return ex.GetBaseException.Message

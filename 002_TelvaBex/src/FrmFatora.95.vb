@@ -42,7 +42,7 @@ Partial Public Class FrmFatora
         Dim header As DataTable = Nothing
         Dim lines As DataTable = Nothing
         Dim report As DataTable = Nothing
-        Dim profit As SilaMarbleProfit = Nothing
+        Dim profit As VelratoMarbleProfit = Nothing
         Try
             If Not Await EnsureInvoiceReadyForPrintAsync() Then Exit Function
 
@@ -137,7 +137,7 @@ Partial Public Class FrmFatora
             End If
             Dim headerRow = header.Rows(0)
 
-            Dim reportHeader As New SilaMarbleReportHeader With {
+            Dim reportHeader As New VelratoMarbleReportHeader With {
                 .InvoiceNumber = GetPrintText(headerRow, "InvoiceNumber", ""),
                 .InvoiceDate = GetPrintDateText(headerRow, "InvoiceDate", CStr(printInvoiceDateFormat)),
                 .CustomerName = GetPrintText(headerRow, "CustomerName", ""),
@@ -145,7 +145,7 @@ Partial Public Class FrmFatora
                 .InvoiceNote = GetPrintText(headerRow, "InvoiceNote", ""),
                 .UserName = printUser
             }
-            If report IsNot Nothing AndAlso report.Rows.Count > 0 Then SilaMarbleReportBrand.ApplyCompanyInfo(reportHeader, report.Rows(0))
+            If report IsNot Nothing AndAlso report.Rows.Count > 0 Then VelratoMarbleReportBrand.ApplyCompanyInfo(reportHeader, report.Rows(0))
             If Sheet_FatoraBottomNote <> "" Then reportHeader.BottomNote = Sheet_FatoraBottomNote
             ' Invariant culture keeps separators out of the numbers. For example, type 3 and
             ' invoice 125 give "3-125".

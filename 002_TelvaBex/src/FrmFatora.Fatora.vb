@@ -22,7 +22,7 @@ Partial Public Class FrmFatora
             Return
         End If
 
-        SilaFormPlacement.CenterOnOwner(search, Me, True)
+        VelratoFormPlacement.CenterOnOwner(search, Me, True)
     End Sub
 
 #Region " Invoice expenses UI "
@@ -99,7 +99,7 @@ Partial Public Class FrmFatora
         If _expensePresentationUpdating OrElse IsDisposed OrElse Disposing OrElse Not InvoiceExpenseUiApplies() Then Return
         _expensePresentationUpdating = True
         Try
-            SilaGridFillWidthHelper.Apply(GridView1, colItemName, False)
+            VelratoGridFillWidthHelper.Apply(GridView1, colItemName, False)
         Finally
             _expensePresentationUpdating = False
         End Try

@@ -17,7 +17,7 @@ Partial Public Class FrmFatora
           _manufacturingUnitNames(output.UnitID), "")
         Dim Response As Object
         Using Editor As New DevExpress.XtraEditors.TextEdit()
-            VelratoManufacturingInputSelection.Attach(Editor)
+            SilaManufacturingInputSelection.Attach(Editor)
             Dim Args As New DevExpress.XtraEditors.XtraInputBoxArgs()
             Args.Owner = Me
             Args.Caption = Caption
@@ -45,7 +45,7 @@ Partial Public Class FrmFatora
             Dim ParseError As String = Nothing
             ' Expressions are accepted. A negative result is rejected as well, and the exception
             ' reaches the caller instead of a False return.
-            If Not VelratoDecimalExpression.TryCalculate(
+            If Not SilaDecimalExpression.TryCalculate(
             Raw,
             ParsedPrice,
             ParseError
@@ -81,7 +81,7 @@ Partial Public Class FrmFatora
         End If
 
         Using editor As New TextEdit()
-            VelratoManufacturingInputSelection.Attach(editor)
+            SilaManufacturingInputSelection.Attach(editor)
             Dim options As New XtraInputBoxArgs()
             options.Owner = Me
             options.Prompt = prompt
@@ -340,7 +340,7 @@ ByVal fastEdit As Boolean)
             ) Then
                 Dim savedHeight As Integer =
                 If(ManufacturingPanelHeightReader Is Nothing,
-                    VelratoInvoiceExpensePanelPreferences.Read(
+                    SilaInvoiceExpensePanelPreferences.Read(
                     resolvedHeightContext),
                     ManufacturingPanelHeightReader(resolvedHeightContext))
                 _manufacturingHeightContext = resolvedHeightContext
@@ -392,7 +392,7 @@ ByVal fastEdit As Boolean)
         _manufacturingHeightWasSaved = True
         Try
             If ManufacturingPanelHeightWriter Is Nothing Then
-                VelratoInvoiceExpensePanelPreferences.Write(
+                SilaInvoiceExpensePanelPreferences.Write(
                 ManufacturingPanelHeightContextKey,
                 _manufacturingPreferredHeight96)
             Else
@@ -435,13 +435,13 @@ ByVal fastEdit As Boolean)
             Next
         End If
 
-        Dim uiRows As New System.ComponentModel.BindingList(Of VelratoManufacturingContributionUiRow)()
+        Dim uiRows As New System.ComponentModel.BindingList(Of SilaManufacturingContributionUiRow)()
         For Each item As VelratoManufacturingBatchContribution In
             _manufacturingBatchDocument.Contributions
             ' When no output or raw line matches, the grid shows the numeric IDs instead of names.
             Dim output As SilaManufacturingBatchOutput =
                 outputs.FirstOrDefault(Function(row) row.OutputLineID = item.OutputLineID)
-            uiRows.Add(New VelratoManufacturingContributionUiRow With {
+            uiRows.Add(New SilaManufacturingContributionUiRow With {
                 .Contribution = item,
                 .Product = If(output Is Nothing,
                               item.OutputLineID.ToString(),
@@ -492,7 +492,7 @@ ByVal fastEdit As Boolean)
                     Dim editor As DevExpress.XtraEditors.BaseEdit =
                         CType(gridView.ActiveEditor, DevExpress.XtraEditors.BaseEdit)
                     If editor Is Nothing Then Return
-                    VelratoManufacturingInputSelection.Attach(editor)
+                    SilaManufacturingInputSelection.Attach(editor)
                 End Sub
             ' Together with MouseDown show mode, this opens the editor on a single click anywhere
             ' in the grid.

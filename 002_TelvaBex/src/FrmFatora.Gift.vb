@@ -155,7 +155,7 @@ Partial Public Class FrmFatora
         ' grid.
         If AddedAny AndAlso hasLaterGridRows Then
             Dim placementError = Await RunItemEntrySqlBatchAsync(useAsyncHeader, New String() {
-                SilaDocumentLineOrder.PlaceChildrenAfterParentSql(
+                VelratoDocumentLineOrder.PlaceChildrenAfterParentSql(
                     OBJ.ToDec(FatoraID.Text),
                     DocumentType_Sheet,
                     parentIDNumber,
@@ -164,7 +164,7 @@ Partial Public Class FrmFatora
                 _giftPlacementMoved = True
             Else
                 ' Placement is cosmetic: the child rows themselves saved fine.
-                SilaFailureDiagnostics.Capture(New InvalidOperationException(placementError), "FrmFatora.GiftLinePlacement")
+                VelratoFailureDiagnostics.Capture(New InvalidOperationException(placementError), "FrmFatora.GiftLinePlacement")
             End If
         End If
 

@@ -85,7 +85,7 @@ Partial Public Class FrmFatora
                     If e.Action = "Quantity" Then
                         Dim calculationError As String = Nothing
                         ' The text may be a formula. It must evaluate to a value above zero.
-                        If Not VelratoDecimalExpression.TryCalculate(e.Row.QuantityText, quantity, calculationError) OrElse quantity <= 0D Then
+                        If Not SilaDecimalExpression.TryCalculate(e.Row.QuantityText, quantity, calculationError) OrElse quantity <= 0D Then
                             Throw New InvalidOperationException("أدخل كمية أو معادلة صحيحة أكبر من صفر.")
                         End If
                         ' Rounds to three places away from zero, so 2.0005 becomes 2.001. A

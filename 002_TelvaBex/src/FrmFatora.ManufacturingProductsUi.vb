@@ -177,7 +177,7 @@ Partial Public Class FrmFatora
         If _manufacturingProductsUi IsNot Nothing OrElse OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing Then Return
         ' The page is created for every form type but shown only for type 14. Later state updates
         ' toggle it.
-        _manufacturingProductsPage = New SilaManufacturingProductsPage() With {.PageVisible = CBool(FormType_Number = 14)}
+        _manufacturingProductsPage = New VelratoManufacturingProductsPage() With {.PageVisible = CBool(FormType_Number = 14)}
         _manufacturingProductsUi = New VelratoManufacturingProductsGridUi() With {.Dock = DockStyle.Fill, .MutationAllowed = AddressOf ManufacturingBatchCanInteract, .MutationDeniedReason = AddressOf ManufacturingBatchEditBlockedReason}
         _manufacturingProductsUi.ConfigureItemMenu = AddressOf ConfigureManufacturingItemMenu
         AddHandler _manufacturingProductsUi.ProductActionRequested, AddressOf ManufacturingProductActionRequested
@@ -245,7 +245,7 @@ Partial Public Class FrmFatora
     Private Function ManufacturingEditPermissionCached(action As String) As Boolean
         ' The cache key combines connection string, current user number and action, so a change of
         ' any of them forces a new evaluation.
-        Dim key = (If(OBJ.SQLconn Is Nothing, "", OBJ.SQLconn.ConnectionString)) & "|" & SilaWorkspaceAuthorizationService.CurrentUserNumber().ToString(CultureInfo.InvariantCulture) & "|" & action
+        Dim key = (If(OBJ.SQLconn Is Nothing, "", OBJ.SQLconn.ConnectionString)) & "|" & VelratoWorkspaceAuthorizationService.CurrentUserNumber().ToString(CultureInfo.InvariantCulture) & "|" & action
         If _manufacturingEditPermissionKey IsNot Nothing AndAlso String.Equals(_manufacturingEditPermissionKey, key, StringComparison.Ordinal) AndAlso
            Environment.TickCount - _manufacturingEditPermissionTick < ManufacturingSettingMemoMilliseconds AndAlso Environment.TickCount - _manufacturingEditPermissionTick >= 0 Then
             Return _manufacturingEditPermission

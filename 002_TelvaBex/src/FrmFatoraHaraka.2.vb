@@ -8,13 +8,13 @@ Partial Public Class FrmFatoraHaraka
     Inherits DevExpress.XtraEditors.XtraForm
 
     Private Sub InitializeManufacturingDemandCommands(sender As Object, e As EventArgs) Handles MyBase.Load
-        If Not SilaModuleAccessService.ManufacturingActivityAvailable() Then Return
-        If Not SilaManufacturingDemandService.CanDisplay() Then Return
+        If Not VelratoModuleAccessService.ManufacturingActivityAvailable() Then Return
+        If Not VelratoManufacturingDemandService.CanDisplay() Then Return
 
         GridView1.OptionsSelection.MultiSelect = True
         GridView1.OptionsSelection.MultiSelectMode = GridMultiSelectMode.CheckBoxRowSelect
         _manufacturingSelectionMode = True
-        SilaManufacturingDemandGridSupport.ApplySelectionAppearance(GridView1)
+        VelratoManufacturingDemandGridSupport.ApplySelectionAppearance(GridView1)
     End Sub
 
     Private Sub ManufacturingDemandPopup(sender As Object, e As PopupMenuShowingEventArgs) Handles GridView1.PopupMenuShowing
@@ -29,8 +29,8 @@ Partial Public Class FrmFatoraHaraka
             Next
         End If
 
-        If Not SilaModuleAccessService.ManufacturingActivityAvailable() Then Return
-        If Not SilaManufacturingDemandService.CanDisplay() Then Return
+        If Not VelratoModuleAccessService.ManufacturingActivityAvailable() Then Return
+        If Not VelratoManufacturingDemandService.CanDisplay() Then Return
         If e.MenuType <> DevExpress.XtraGrid.Views.Grid.GridMenuType.Row AndAlso e.MenuType <> DevExpress.XtraGrid.Views.Grid.GridMenuType.Column Then Return
 
         Dim hit As GridHitInfo = e.HitInfo
@@ -56,7 +56,7 @@ Partial Public Class FrmFatoraHaraka
             AddressOf CreateManufacturingDemand) With {
             .Tag = ManufacturingDemandCommandTag,
             .BeginGroup = hasChildItems,
-            .Enabled = Not _reportQueryRunning AndAlso SilaManufacturingDemandService.CanCreate() AndAlso SelectedManufacturingDemandInvoices().Count > 0
+            .Enabled = Not _reportQueryRunning AndAlso VelratoManufacturingDemandService.CanCreate() AndAlso SelectedManufacturingDemandInvoices().Count > 0
         }
         e.Menu.Items.Add(item)
     End Sub
@@ -85,7 +85,7 @@ Partial Public Class FrmFatoraHaraka
     Private Sub CreateManufacturingDemand(sender As Object, e As EventArgs)
         ' Repeat the menu checks, since the handler can run after the state has changed.
         If _reportQueryRunning Then Return
-        If Not SilaModuleAccessService.ManufacturingActivityAvailable() OrElse Not SilaManufacturingDemandService.CanCreate() Then Return
+        If Not VelratoModuleAccessService.ManufacturingActivityAvailable() OrElse Not VelratoManufacturingDemandService.CanCreate() Then Return
 
         Try
             Dim invoices As List(Of VelratoManufacturingDemandInvoiceKey) = SelectedManufacturingDemandInvoices()

@@ -59,7 +59,7 @@ Partial Public Class FrmFatoraHaraka
         Get
             ' The key differs by whether manufacturing selection is active, so the column plan
             ' gets a separate layout key in each mode.
-            Return If(SilaManufacturingDemandGridSupport.SelectionActive(), "S-C1552", "S-C1486")
+            Return If(VelratoManufacturingDemandGridSupport.SelectionActive(), "S-C1552", "S-C1486")
         End Get
     End Property
 
@@ -85,7 +85,7 @@ Partial Public Class FrmFatoraHaraka
         If Not SilaReportDimensions.ProjectsVisible() Then colProjectName.Visible = False
         If Not SilaReportDimensions.BranchesVisible() Then colBranchName.Visible = False
         If Not SilaReportDimensions.CostCentersVisible() Then colTreeCostName.Visible = False
-        If Not SilaManufacturingDemandGridSupport.SelectionActive() Then colSilaMfgStatus.Visible = False
+        If Not VelratoManufacturingDemandGridSupport.SelectionActive() Then colSilaMfgStatus.Visible = False
     End Sub
 
     Private Sub InvoiceMovementDefaultsForOldLayout()
@@ -101,7 +101,7 @@ Partial Public Class FrmFatoraHaraka
 
         colProjectName.Visible = SilaReportDimensions.ProjectsVisible()
         colBranchName.Visible = SilaReportDimensions.BranchesVisible()
-        colSilaMfgStatus.Visible = SilaManufacturingDemandGridSupport.SelectionActive()
+        colSilaMfgStatus.Visible = VelratoManufacturingDemandGridSupport.SelectionActive()
 
         ' This mirrors the rule in EnforceInvoiceMovementColumnRules. colMandobQema stays hidden
         ' here even for users who may see amounts.
@@ -254,7 +254,7 @@ Partial Public Class FrmFatoraHaraka
 
         ' The manufacturing status column can be shown or hidden only while that selection is
         ' active.
-        Dim sharedColumnSelection = SilaManufacturingDemandGridSupport.SelectionActive()
+        Dim sharedColumnSelection = VelratoManufacturingDemandGridSupport.SelectionActive()
         colSilaMfgStatus.OptionsColumn.AllowShowHide = sharedColumnSelection
         colSilaMfgStatus.Visible = sharedColumnSelection
         ' The plan is attached only after every visibility and AllowShowHide setting above, so it
@@ -319,7 +319,7 @@ Partial Public Class FrmFatoraHaraka
         ToDate.EditValue = Now.Date
         EstehqaqDate.EditValue = Now
         RefreshDocumentUserScope()
-        Dim docQ As String = "SELECT * FROM TblDocumentType WHERE DocumentType<>7 AND DocumentType<>8 AND DocumentType<>9 AND DocumentType<>11 AND DocumentType<>12 AND DocumentType<>19 AND DocumentType<>20 AND DocumentType<>21" & SilaOrderWorkflowSettings.HiddenDocumentTypeFilter("DocumentType", "AND") & "ORDER BY DocumentType"
+        Dim docQ As String = "SELECT * FROM TblDocumentType WHERE DocumentType<>7 AND DocumentType<>8 AND DocumentType<>9 AND DocumentType<>11 AND DocumentType<>12 AND DocumentType<>19 AND DocumentType<>20 AND DocumentType<>21" & VelratoOrderWorkflowSettings.HiddenDocumentTypeFilter("DocumentType", "AND") & "ORDER BY DocumentType"
         Dim documentTypeLoadError As String = Nothing
         Try
             documentTypeLoadError = OBJ.FillDxList(DocumentTypeName, docQ, "DocumentTypeName", "DocumentType")
@@ -402,7 +402,7 @@ Partial Public Class FrmFatoraHaraka
         SilaGridPrint.PrepareRightToLeft(link)
         ColumnPlan().PreparePrint(link)
         link.RightToLeftLayout = True
-        SilaReportFrame.Apply(link, BuildPrintFrame(company))
+        VelratoReportFrame.Apply(link, BuildPrintFrame(company))
         system.ExportOptions.PrintPreview.DefaultFileName = "تقرير حركة الفواتير"
         Return link
     End Function

@@ -19,7 +19,7 @@ Partial Public Class FrmFatoraHaraka
             ' Totals are shown only while the invoice total column is visible. Otherwise the
             ' footer is emptied.
             If colFatoraTotal.Visible = True Then
-                _reportFooterPresenter.SetModel(SilaInventoryReportFooterModel.FromInvoiceRows(footerTable,
+                _reportFooterPresenter.SetModel(VelratoInventoryReportFooterModel.FromInvoiceRows(footerTable,
                     SilaInventoryReportQueryPolicy.CanViewCosts()))
             Else
                 _reportFooterPresenter.Clear()
@@ -32,7 +32,7 @@ Partial Public Class FrmFatoraHaraka
         ' In manufacturing selection mode the focused row is painted by the helper, and type
         ' colouring is skipped for it.
         If _manufacturingSelectionMode AndAlso
-           SilaManufacturingDemandGridSupport.PaintFocusedRow(sender, GridView1, e.RowHandle, e.Appearance) Then
+           VelratoManufacturingDemandGridSupport.PaintFocusedRow(sender, GridView1, e.RowHandle, e.Appearance) Then
             Return
         End If
         ' Negative handles are not data rows, so they are never coloured.
@@ -73,8 +73,8 @@ Partial Public Class FrmFatoraHaraka
     Private Sub TreeName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles TreeName.ButtonClick
         ' The delete button is routed through KeyDown as a Delete key and marked. The Click
         ' event that follows then sees the mark and does not open the search.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -114,7 +114,7 @@ Partial Public Class FrmFatoraHaraka
     End Sub
 
     Private Sub TreeName_Click(sender As Object, e As EventArgs) Handles TreeName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Exit Sub
         End If
         ' In Standard text style a click only places the caret instead of opening the search.
@@ -123,8 +123,8 @@ Partial Public Class FrmFatoraHaraka
     End Sub
 
     Private Sub StoreName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles StoreName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             StoreName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -151,7 +151,7 @@ Partial Public Class FrmFatoraHaraka
     End Sub
 
     Private Sub StoreName_Click(sender As Object, e As EventArgs) Handles StoreName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Exit Sub
         End If
         If StoreName.Properties.TextEditStyle = TextEditStyles.Standard Then Exit Sub
@@ -262,8 +262,8 @@ Partial Public Class FrmFatoraHaraka
     End Sub
 
     Private Sub TreeCostName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles TreeCostName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeCostName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -289,7 +289,7 @@ Partial Public Class FrmFatoraHaraka
     End Sub
 
     Private Sub TreeCostName_Click(sender As Object, e As EventArgs) Handles TreeCostName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Exit Sub
         End If
         If TreeCostName.Properties.TextEditStyle = TextEditStyles.Standard Then Exit Sub
@@ -297,8 +297,8 @@ Partial Public Class FrmFatoraHaraka
     End Sub
 
     Private Sub DocumentTypeName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles SheetName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             DocumentTypeName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -308,15 +308,15 @@ Partial Public Class FrmFatoraHaraka
         ' limited to the user's group when a user number is known, and to the branch scope.
         If WorkspaceDocumentType > 0 Then
             Dim groupCondition As String = String.Empty
-            Dim userNumber As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+            Dim userNumber As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
             If userNumber <> 0 Then
                 groupCondition = " AND SheetID IN (SELECT SheetID FROM TblGroupAndSheet WHERE GroupNo=(SELECT GroupNo FROM TblUser WHERE UserNo=" & userNumber & "))"
             End If
-            frm.Query = "SELECT SheetID AS i, SheetID AS no, SheetName AS name FROM TblSheet WHERE ISNULL(Del,0)<>1 AND DocumentType=" & WorkspaceDocumentType & groupCondition & SilaBranchScope.ViewBookCondition("BranchID") & " ORDER BY SheetName"
+            frm.Query = "SELECT SheetID AS i, SheetID AS no, SheetName AS name FROM TblSheet WHERE ISNULL(Del,0)<>1 AND DocumentType=" & WorkspaceDocumentType & groupCondition & VelratoBranchScope.ViewBookCondition("BranchID") & " ORDER BY SheetName"
         Else
             ' Without a workspace type, the type is taken from the caption in
             ' DocumentTypeName.
-            frm.Query = "SELECT SheetID AS i, SheetID AS no, SheetName AS name FROM TblSheet WHERE DocumentType=" & SilaDocumentTypeNames.DocumentTypeSqlFromCaption(DocumentTypeName.Text) & SilaBranchScope.ViewBookCondition("BranchID") & " ORDER BY SheetName "
+            frm.Query = "SELECT SheetID AS i, SheetID AS no, SheetName AS name FROM TblSheet WHERE DocumentType=" & SilaDocumentTypeNames.DocumentTypeSqlFromCaption(DocumentTypeName.Text) & VelratoBranchScope.ViewBookCondition("BranchID") & " ORDER BY SheetName "
         End If
         frm.GridView1.Columns.ColumnByName("colName").Caption = "اسـم الدفتر"
         frm.Height = 400
@@ -341,7 +341,7 @@ Partial Public Class FrmFatoraHaraka
     End Sub
 
     Private Sub DocumentTypeName_Click(sender As Object, e As EventArgs) Handles SheetName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Exit Sub
         End If
         If SheetName.Properties.TextEditStyle = TextEditStyles.Standard Then Exit Sub

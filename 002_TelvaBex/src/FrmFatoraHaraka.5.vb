@@ -12,8 +12,8 @@ Partial Public Class FrmFatoraHaraka
     ''' search.
     ''' </summary>
     Private Sub TreeName_Mandob_ButtonClick(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles TreeName_Mandob.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeName_Mandob_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -47,7 +47,7 @@ Partial Public Class FrmFatoraHaraka
     End Sub
 
     Private Sub TreeName_Mandob_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TreeName_Mandob.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Exit Sub
         End If
         If TreeName_Mandob.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
@@ -56,8 +56,8 @@ Partial Public Class FrmFatoraHaraka
     End Sub
 
     Private Sub ShippingComName_ButtonClick(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles ShippingComName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ShippingComName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -85,7 +85,7 @@ Partial Public Class FrmFatoraHaraka
     End Sub
 
     Private Sub ShippingComName_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ShippingComName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Exit Sub
         End If
         If ShippingComName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
@@ -94,8 +94,8 @@ Partial Public Class FrmFatoraHaraka
     End Sub
 
     Private Sub GarmetraAmalName_ButtonClick(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles GarmetraAmalName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             GarmetraAmalName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -128,7 +128,7 @@ Partial Public Class FrmFatoraHaraka
     End Sub
 
     Private Sub GarmetraAmalName_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles GarmetraAmalName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Exit Sub
         End If
         If GarmetraAmalName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
@@ -144,13 +144,13 @@ Partial Public Class FrmFatoraHaraka
         Dim xColor As Color
         If OBJ.ToDec(GarmetraAmalState.Text) = 0 Then
             ' xColor is still the default Color value (Color.Empty) at this point.
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(Me.GarmetraAmalName, xColor)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(Me.GarmetraAmalName, xColor)
         ElseIf OBJ.ToDec(GarmetraAmalState.Text) = 1 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(Me.GarmetraAmalName, Color.Orange)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(Me.GarmetraAmalName, Color.Orange)
         ElseIf OBJ.ToDec(GarmetraAmalState.Text) = 2 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(Me.GarmetraAmalName, Color.MediumSeaGreen)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(Me.GarmetraAmalName, Color.MediumSeaGreen)
         ElseIf OBJ.ToDec(GarmetraAmalState.Text) = 3 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(Me.GarmetraAmalName, Color.LightCoral)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(Me.GarmetraAmalName, Color.LightCoral)
         End If
         If OBJ.ToDec(GarmetraAmalState.Text) = 0 Then
             xColor = Me.GarmetraAmalName.BackColor
@@ -159,7 +159,7 @@ Partial Public Class FrmFatoraHaraka
 
     Private Sub GridView1_RowCellStyle(ByVal sender As Object, ByVal e As DevExpress.XtraGrid.Views.Grid.RowCellStyleEventArgs) Handles GridView1.RowCellStyle
         If _manufacturingSelectionMode Then
-            SilaManufacturingDemandGridSupport.StyleStatusCell(sender, GridView1, colSilaMfgStatus, e)
+            VelratoManufacturingDemandGridSupport.StyleStatusCell(sender, GridView1, colSilaMfgStatus, e)
         End If
         ' Overdue highlighting applies only once a due date is set. Until then, rows keep only the
         ' manufacturing status style.
@@ -173,12 +173,12 @@ Partial Public Class FrmFatoraHaraka
                 ' below still applies to every cell in the row.
                 e.Appearance.BackColor = Color.FromArgb(150, Color.LightCoral)
             End If
-            SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+            VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
         ElseIf e.RowHandle >= 0 AndAlso OBJ.ToDec(GridView1.GetRowCellDisplayText(e.RowHandle, colDaysOverdue)) > 0 Then
             If e.Column.Name = colDaysOverdue.Name Then
                 e.Appearance.BackColor = Color.FromArgb(150, Color.LightGreen)
             End If
-            SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+            VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
         End If
     End Sub
 

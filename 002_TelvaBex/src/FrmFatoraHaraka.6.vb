@@ -28,7 +28,7 @@ Partial Public Class FrmFatoraHaraka
                 Wh += " AND TreeCostID=" & OBJ.ToDec(TreeCostID.Text)
             End If
             Wh += SilaDimensionTags.ProjectCondition("a.ProjectID", ProjectID.Text)
-            Wh += SilaBranchScope.ReportFilter("a.BranchID", BranchID.Text)
+            Wh += VelratoBranchScope.ReportFilter("a.BranchID", BranchID.Text)
             If FatoraSaarchType.SelectedIndex = 0 Then
                 Wh += " AND a.SaveUser=" & User
             End If
@@ -77,8 +77,8 @@ Partial Public Class FrmFatoraHaraka
             End If
             ' The aliases invoiceCommission and invoiceProfit are read by the FatoraRebah and
             ' MandobQema columns, so they must match those names.
-            Dim commissionApply = SilaInvoiceProfitCalculationService.BuildCommissionApply("a", "invoiceCommission")
-            Dim marginApply = SilaInvoiceProfitCalculationService.BuildInvoiceMarginApply("a", "invoiceProfit", "invoiceCommission")
+            Dim commissionApply = VelratoInvoiceProfitCalculationService.BuildCommissionApply("a", "invoiceCommission")
+            Dim marginApply = VelratoInvoiceProfitCalculationService.BuildInvoiceMarginApply("a", "invoiceProfit", "invoiceCommission")
 
             ' --- 1. حساب ربح الفاتورة (هامش الربح) ---
             Dim rebahQ As String = "CASE WHEN s.DocumentType IN (1,3) THEN invoiceProfit.TotalMargin ELSE NULL END AS FatoraRebah"
@@ -174,17 +174,17 @@ Partial Public Class FrmFatoraHaraka
             ' Coverage columns and the coverage join are added only when
             ' TblManufacturingDemandLink exists. Any error here falls back to no join, and the
             ' search continues.
-            Dim manufacturingLoad As Boolean = SilaManufacturingDemandGridSupport.SelectionActive()
+            Dim manufacturingLoad As Boolean = VelratoManufacturingDemandGridSupport.SelectionActive()
             Dim coverageJoin As String = ""
             If manufacturingLoad Then
                 Try
-                    Dim q = Await SilaReadOnlyDataLoader.GetCachedDataTableAsync(
+                    Dim q = Await VelratoReadOnlyDataLoader.GetCachedDataTableAsync(
                         "Static.TblManufacturingDemandLink.Exists",
                         "SELECT CASE WHEN OBJECT_ID(N'dbo.TblManufacturingDemandLink',N'U') IS NULL THEN 0 ELSE 1 END AS Ready",
                         30, CancellationToken.None)
                     If q IsNot Nothing AndAlso q.Rows.Count = 1 AndAlso OBJ.ToDec(q.Rows(0)("Ready")) = 1D Then
-                        finalColumns += SilaManufacturingDemandGridSupport.InvoiceCoverageColumnsSql()
-                        coverageJoin = SilaManufacturingDemandGridSupport.InvoiceCoverageJoinSql("a")
+                        finalColumns += VelratoManufacturingDemandGridSupport.InvoiceCoverageColumnsSql()
+                        coverageJoin = VelratoManufacturingDemandGridSupport.InvoiceCoverageJoinSql("a")
                     End If
                 Catch
                     coverageJoin = ""
@@ -194,7 +194,7 @@ Partial Public Class FrmFatoraHaraka
             ' The WHERE 1=1 lets Wh start with AND. sumParams carries the date parameters added by
             ' DateRange.
             Dim tOsama As DataTable =
-                Await SilaReadOnlyDataLoader.ExecuteDataTableAsync(
+                Await VelratoReadOnlyDataLoader.ExecuteDataTableAsync(
                     "SELECT " & finalColumns &
                     " FROM TblFatora a JOIN TblSheet s ON a.DocumentType=s.SheetID " &
                     commissionApply &
@@ -206,11 +206,11 @@ Partial Public Class FrmFatoraHaraka
             ' history log.
             If searchVersion <> _searchVersion OrElse IsDisposed Then Exit Sub
             If manufacturingLoad Then
-                SilaManufacturingDemandGridSupport.ApplyInvoiceStatus(tOsama)
+                VelratoManufacturingDemandGridSupport.ApplyInvoiceStatus(tOsama)
             End If
             BindReportGrid(tOsama)
             If manufacturingLoad Then
-                ShowManufacturingNote(SilaManufacturingDemandGridSupport.LastManufacturedLine(tOsama))
+                ShowManufacturingNote(VelratoManufacturingDemandGridSupport.LastManufacturedLine(tOsama))
             End If
             _appliedReportFilterTitle = presentationSnapshot
             _reportFilterPresentation.CommitApplied(presentationSnapshot)

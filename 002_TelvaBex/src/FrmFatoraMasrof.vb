@@ -119,7 +119,7 @@ Public Class FrmFatoraMasrof
         SilaGridPrint.PrepareRightToLeft(printableComponentLink1)
         printableComponentLink1.RightToLeftLayout = True
 
-        SilaReportFrame.Apply(printableComponentLink1, BuildPrintFrame())
+        VelratoReportFrame.Apply(printableComponentLink1, BuildPrintFrame())
 
         PrintingSystemX.ExportOptions.PrintPreview.DefaultFileName = "إجمالي مصاريف فاتورة"
         FrmReport.docViewer.DocumentSource = printableComponentLink1

@@ -89,7 +89,7 @@ Partial Public Class FrmFinalReport
             .InitialReportBranch = _statementContext.BranchId,
             .FinalAccountDrilldownKey = targetKey
         }
-        SilaFormPlacement.CenterOnOwner(frm, Me, False)
+        VelratoFormPlacement.CenterOnOwner(frm, Me, False)
         frm.Show(Me)
     End Sub
 
@@ -100,7 +100,7 @@ Partial Public Class FrmFinalReport
 
     Private Sub ShowFinalInventoryBalance()
         Dim frm As Form = New FrmMakhzonMelsavel With {.MinimizeBox = False}
-        SilaFormPlacement.CenterOnOwner(frm, Me, False)
+        VelratoFormPlacement.CenterOnOwner(frm, Me, False)
         frm.Show(Me)
     End Sub
 

@@ -134,10 +134,10 @@ Partial Public Class FrmFinalReport
                 ' add one each.
                 HeaderString &= vbCrLf & vbCrLf & " مركز التكلفة: " & TreeCostName.Text.Trim
             End If
-            If VelratoDimensionTags.ToId(ProjectID.Text) <> 0 Then
+            If SilaDimensionTags.ToId(ProjectID.Text) <> 0 Then
                 HeaderString &= vbCrLf & " المشروع: " & ProjectName.Text.Trim
             End If
-            HeaderString &= VelratoDimensionUi.BranchTitleSuffix(BranchID, BranchName, vbCrLf & " الفرع: ")
+            HeaderString &= SilaDimensionUi.BranchTitleSuffix(BranchID, BranchName, vbCrLf & " الفرع: ")
 
         ElseIf XtraTabControl1.SelectedTabPage.Name = PageArbah.Name Then
             HeaderString &= " حساب الأرباح والخسائر عن الفترة "
@@ -151,10 +151,10 @@ Partial Public Class FrmFinalReport
             If OBJ.ToDec(TreeCostID.Text) <> 0 Then
                 HeaderString &= vbCrLf & vbCrLf & " مركز التكلفة: " & TreeCostName.Text.Trim
             End If
-            If VelratoDimensionTags.ToId(ProjectID.Text) <> 0 Then
+            If SilaDimensionTags.ToId(ProjectID.Text) <> 0 Then
                 HeaderString &= vbCrLf & " المشروع: " & ProjectName.Text.Trim
             End If
-            HeaderString &= VelratoDimensionUi.BranchTitleSuffix(BranchID, BranchName, vbCrLf & " الفرع: ")
+            HeaderString &= SilaDimensionUi.BranchTitleSuffix(BranchID, BranchName, vbCrLf & " الفرع: ")
 
         ElseIf XtraTabControl1.SelectedTabPage.Name = PageMezania.Name Then
             HeaderString &= " الـمـيزانيــة العمومية "
@@ -169,10 +169,10 @@ Partial Public Class FrmFinalReport
             If OBJ.ToDec(TreeCostID.Text) <> 0 Then
                 HeaderString &= vbCrLf & vbCrLf & " مركز التكلفة: " & TreeCostName.Text.Trim
             End If
-            If VelratoDimensionTags.ToId(ProjectID.Text) <> 0 Then
+            If SilaDimensionTags.ToId(ProjectID.Text) <> 0 Then
                 HeaderString &= vbCrLf & " المشروع: " & ProjectName.Text.Trim
             End If
-            HeaderString &= VelratoDimensionUi.BranchTitleSuffix(BranchID, BranchName, vbCrLf & " الفرع: ")
+            HeaderString &= SilaDimensionUi.BranchTitleSuffix(BranchID, BranchName, vbCrLf & " الفرع: ")
 
         ElseIf XtraTabControl1.SelectedTabPage.Name = PageTashgeel.Name Then
             HeaderString &= " حساب التشغيل عن الفترة "
@@ -186,10 +186,10 @@ Partial Public Class FrmFinalReport
             If OBJ.ToDec(TreeCostID.Text) <> 0 Then
                 HeaderString &= vbCrLf & vbCrLf & " مركز التكلفة: " & TreeCostName.Text.Trim
             End If
-            If VelratoDimensionTags.ToId(ProjectID.Text) <> 0 Then
+            If SilaDimensionTags.ToId(ProjectID.Text) <> 0 Then
                 HeaderString &= vbCrLf & " المشروع: " & ProjectName.Text.Trim
             End If
-            HeaderString &= VelratoDimensionUi.BranchTitleSuffix(BranchID, BranchName, vbCrLf & " الفرع: ")
+            HeaderString &= SilaDimensionUi.BranchTitleSuffix(BranchID, BranchName, vbCrLf & " الفرع: ")
 
         ElseIf XtraTabControl1.SelectedTabPage.Name = PageMolakhesAldakhl.Name Then
             HeaderString &= " حساب ملخص الدخل عن الفترة "
@@ -203,10 +203,10 @@ Partial Public Class FrmFinalReport
             If OBJ.ToDec(TreeCostID.Text) <> 0 Then
                 HeaderString &= vbCrLf & vbCrLf & " مركز التكلفة: " & TreeCostName.Text.Trim
             End If
-            If VelratoDimensionTags.ToId(ProjectID.Text) <> 0 Then
+            If SilaDimensionTags.ToId(ProjectID.Text) <> 0 Then
                 HeaderString &= vbCrLf & " المشروع: " & ProjectName.Text.Trim
             End If
-            HeaderString &= VelratoDimensionUi.BranchTitleSuffix(BranchID, BranchName, vbCrLf & " الفرع: ")
+            HeaderString &= SilaDimensionUi.BranchTitleSuffix(BranchID, BranchName, vbCrLf & " الفرع: ")
         End If
 
         Dim Heading As TextBrick = e.Graph.DrawString(HeaderString, Color.Black, New RectangleF(10, 10, 1000, 150), BorderSide.None)
@@ -243,7 +243,7 @@ Partial Public Class FrmFinalReport
             link.Component = GridControl5
         End If
 
-        VelratoGridPrint.PrepareRightToLeft(link)
+        SilaGridPrint.PrepareRightToLeft(link)
         AddHandler link.CreateMarginalHeaderArea, AddressOf Link_CreateMarginalHeaderArea
 
         link.Landscape = True
@@ -251,7 +251,7 @@ Partial Public Class FrmFinalReport
         link.Margins.Bottom = 5
         ' The larger top margin makes room for the extra cost centre or project lines in the
         ' marginal header. The branch line does not change the margin.
-        If OBJ.ToDec(TreeCostID.Text) <> 0 OrElse VelratoDimensionTags.ToId(ProjectID.Text) <> 0 Then
+        If OBJ.ToDec(TreeCostID.Text) <> 0 OrElse SilaDimensionTags.ToId(ProjectID.Text) <> 0 Then
             link.Margins.Top = 200
         Else
             link.Margins.Top = 150

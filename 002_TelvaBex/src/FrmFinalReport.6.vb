@@ -35,8 +35,8 @@ Partial Public Class FrmFinalReport
             Dim f_BranchID As Long = SilaDimensionTags.ToId(BranchID.Text)
             ' Two filters because the journal and transaction queries use different table aliases,
             ' a and b.
-            Dim branchFilterJr As String = SilaBranchScope.ReportFilter("a.BranchID", BranchID.Text)
-            Dim branchFilterTr As String = SilaBranchScope.ReportFilter("b.BranchID", BranchID.Text)
+            Dim branchFilterJr As String = VelratoBranchScope.ReportFilter("a.BranchID", BranchID.Text)
+            Dim branchFilterTr As String = VelratoBranchScope.ReportFilter("b.BranchID", BranchID.Text)
             Dim accountOutput As New SilaFinalAccountsOutputContext(f_fromdate, f_ToDate, CLng(f_TreeCostID), f_ProjectID, f_BranchID,
                                                                     TreeCostName.Text, ProjectName.Text, SilaDimensionUi.BranchTitleSuffix(BranchID, BranchName, "  الفرع: "), Convert.ToString(SysCompanyName), Date.Today)
             ' Stops a second search from starting while this one is still loading.
@@ -63,7 +63,7 @@ Partial Public Class FrmFinalReport
                                                                ' The stock refresh must run before Load so the
                                                                ' statements use the updated valuation.
                                                                PrepareFinalAccountBalances(db, RefreshBalances = DialogResult.Yes)
-                                                               Return SilaFinalAccountsService.Load(New SilaFinalAccountsScope(
+                                                               Return VelratoFinalAccountsService.Load(New SilaFinalAccountsScope(
                                                                        db.SQLconn.ConnectionString,
                                                                        f_fromdate,
                                                                        f_ToDate,

@@ -36,7 +36,7 @@ Partial Public Class FrmFinalTableFatora
         ' The flag keeps a handler that was never added from being removed. Leaving it attached
         ' would let the session keep calling into a disposed form.
         If _finalBranchHook Then
-            RemoveHandler VelratoBranchSession.WorkBranchChanged, AddressOf FinalWorkBranchChanged
+            RemoveHandler SilaBranchSession.WorkBranchChanged, AddressOf FinalWorkBranchChanged
         End If
     End Sub
 
@@ -49,12 +49,12 @@ Partial Public Class FrmFinalTableFatora
                                                     currencyName As String)
         If balance Is Nothing OrElse
            Not balance.IsComplete OrElse
-           Not VelratoScopedAccountBalance.IsCurrent(balance) Then
+           Not SilaScopedAccountBalance.IsCurrent(balance) Then
             VelratoCustomerPrintFields.HideUnavailableBalance(report)
             Return
         End If
 
-        Dim branchName As String = VelratoScopedAccountBalance.PrintBranchName(balance)
+        Dim branchName As String = SilaScopedAccountBalance.PrintBranchName(balance)
         ' The dash separator is added only when there is a branch name, so an empty name leaves no
         ' leading dash.
         If branchName <> "" Then

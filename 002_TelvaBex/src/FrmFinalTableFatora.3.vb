@@ -371,7 +371,7 @@ ORDER BY DocumentDate, QaidID
             ' currencies. A thrown error is captured and returns an empty result instead.
             batch = Await SilaScopedAccountBalance.ReadAccountsAsync(source, {account}, currency, currency, New Long?(0))
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "FinalInvoice.CompanySettlementCapture", "")
+            VelratoFailureDiagnostics.Capture(ex, "FinalInvoice.CompanySettlementCapture", "")
             Return New CompanySettlementRead()
         End Try
 

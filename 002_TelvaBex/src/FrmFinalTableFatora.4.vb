@@ -13,7 +13,7 @@ Partial Public Class FrmFinalTableFatora
         Dim treeId = Me.TreeID
         Dim documentType = DocumentType_Sheet
         Dim connectionString = TelvaBexModule.OBJ.SQLconn.ConnectionString
-        Dim userNo = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim userNo = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         ' Cleared before awaiting so a previous invoice's remainder is never shown while loading.
         _companySettlementBalance = Nothing
         TextAlmadfoo.Text = ""
@@ -29,7 +29,7 @@ Partial Public Class FrmFinalTableFatora
            treeId <> Me.TreeID OrElse
            documentType <> DocumentType_Sheet OrElse
            connectionString <> TelvaBexModule.OBJ.SQLconn.ConnectionString OrElse
-           userNo <> SilaWorkspaceAuthorizationService.CurrentUserNumber() Then
+           userNo <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() Then
             Return False
         End If
         If result.Context IsNot Nothing Then
@@ -40,7 +40,7 @@ Partial Public Class FrmFinalTableFatora
                treeId <> Me.TreeID OrElse
                documentType <> DocumentType_Sheet OrElse
                connectionString <> TelvaBexModule.OBJ.SQLconn.ConnectionString OrElse
-               userNo <> SilaWorkspaceAuthorizationService.CurrentUserNumber() Then Return False
+               userNo <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() Then Return False
         End If
 
         _companySettlementBalance = result.Amount
@@ -92,7 +92,7 @@ Partial Public Class FrmFinalTableFatora
             ' that one is logged.
             Await Task.WhenAll(RefreshFinalBranchBalanceAsync(), RefreshFinalCompanyBalanceAsync())
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "FinalInvoice.BalanceDisplay", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "FinalInvoice.BalanceDisplay", "", Nothing)
         End Try
     End Function
 

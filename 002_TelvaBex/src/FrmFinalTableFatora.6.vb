@@ -69,7 +69,7 @@ Partial Friend NotInheritable Class fer
                 result.Amount = Nothing
             End If
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "FinalInvoice.CompanySettlementRead", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "FinalInvoice.CompanySettlementRead", "", Nothing)
             result.Amount = Nothing
         End Try
         Return result

@@ -32,7 +32,7 @@ Public Class FrmFinancialComparativeImport
     Public Property TargetPeriodID As Long
 
     Private Sub FrmFinancialComparativeImport_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        Dim period = SilaFinancialStatementsSchemaService.GetPeriod(TargetPeriodID, Nothing)
+        Dim period = VelratoFinancialStatementsSchemaService.GetPeriod(TargetPeriodID, Nothing)
         If period IsNot Nothing Then
             ' Defaults the source range to the target period one year earlier, e.g.
             ' 2024-01-01..2024-12-31 becomes 2023-01-01..2023-12-31. If the period is not found,
@@ -62,7 +62,7 @@ Public Class FrmFinancialComparativeImport
 
     Private Sub FrmFinancialComparativeImport_KeyDown(sender As Object, e As KeyEventArgs) Handles MyBase.KeyDown
         ' Escape closes only without modifiers and only when SilaEscClose.ShouldClose agrees.
-        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Me.DialogResult = DialogResult.Cancel
             Me.Close()
@@ -97,7 +97,7 @@ Public Class FrmFinancialComparativeImport
             Me.DialogResult = DialogResult.OK
             Me.Close()
         Catch ex As Exception
-            Me.ImportStatus.Text = SilaFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
+            Me.ImportStatus.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmFinancialComparativeImport.BtnImport_Click", Me, ex.Message, MessageBoxIcon.Error, "")
         Finally
             ' Closing the wait form is guarded because showing it may have failed.

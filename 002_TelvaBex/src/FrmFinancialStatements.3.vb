@@ -55,7 +55,7 @@ Partial Public Class FrmFinancialStatements
         Dim canSeeAll As Boolean = SilaBranchSession.CanSeeAllBranches()
         Dim connectionString As String = Nothing
         Try
-            connectionString = SilaFinancialStatementsSchemaService.ResolveConnectionString(Nothing)
+            connectionString = VelratoFinancialStatementsSchemaService.ResolveConnectionString(Nothing)
         Catch
             ' Only users without all-branch rights get a scope failure. Users who can see all
             ' branches fall back to an unscoped view with the picker hidden.
@@ -286,7 +286,7 @@ Partial Public Class FrmFinancialStatements
         ToDate.EditValue = CDate(row("ToDate"))
         ' FrameworkCode is cast straight to SilaFinancialReportingProfile, so stored codes must
         ' match the enum values.
-        ProfileName.Text = SilaFinancialStatementsSchemaService.ProfileCaption(CType(Convert.ToInt32(row("FrameworkCode")), SilaFinancialReportingProfile))
+        ProfileName.Text = VelratoFinancialStatementsSchemaService.ProfileCaption(CType(Convert.ToInt32(row("FrameworkCode")), SilaFinancialReportingProfile))
         ' A scale of 1000 or more selects index 1 and anything smaller selects index 0. For
         ' example, 1000 gives 1 and 1 gives 0.
         DisplayScaleName.SelectedIndex = If(Decimal.Compare(Convert.ToDecimal(row("DisplayScale")), 1000D) >= 0, 1, 0)
@@ -333,7 +333,7 @@ Partial Public Class FrmFinancialStatements
         StatusLabel.Text = If(read.State = SilaFinancialReadState.Denied,
                               "لا تصريح لعرض قوائم هذا الفرع - ",
                               "القوائم غير متاحة لهذا الفرع - ") & read.Message
-        SilaWorkspaceThemeHelper.ApplySemanticForeground(StatusLabel, Color.Maroon)
+        VelratoWorkspaceThemeHelper.ApplySemanticForeground(StatusLabel, Color.Maroon)
         UpdateButtons()
     End Sub
 

@@ -52,13 +52,13 @@ Partial Public Class FrmFinancialStatements
         Dim issueID As Long = CurrentIssueID()
         ' With no package loaded, the status counts as Draft, which keeps Approve and official
         ' printing disabled.
-        Dim status As VelratoFinancialIssueStatus = If(_currentPackage Is Nothing, VelratoFinancialIssueStatus.Draft, _currentPackage.IssueStatus)
+        Dim status As SilaFinancialIssueStatus = If(_currentPackage Is Nothing, SilaFinancialIssueStatus.Draft, _currentPackage.IssueStatus)
         Dim singleBranch As Boolean = SingleBranchSelected()
         ' Prepare and Import apply only to an unissued view (issue ID 0) of the whole company.
         ' Approve, Revision and official printing need an existing issue.
         BtnPrepare.Enabled = Not singleBranch AndAlso issueID = 0 AndAlso _currentPackage IsNot Nothing AndAlso VelratoFinancialStatementsSchemaService.HasPermission("AllowPrepareFinancialStatements", Nothing)
         ' Approval is allowed only from the Prepared state.
-        BtnApprove.Enabled = Not singleBranch AndAlso issueID <> 0 AndAlso status = VelratoFinancialIssueStatus.Prepared AndAlso VelratoFinancialStatementsSchemaService.HasPermission("AllowApproveFinancialStatements", Nothing)
+        BtnApprove.Enabled = Not singleBranch AndAlso issueID <> 0 AndAlso status = SilaFinancialIssueStatus.Prepared AndAlso VelratoFinancialStatementsSchemaService.HasPermission("AllowApproveFinancialStatements", Nothing)
         BtnRevision.Enabled = Not singleBranch AndAlso issueID <> 0 AndAlso VelratoFinancialStatementsSchemaService.HasPermission("AllowPrepareFinancialStatements", Nothing)
         BtnSetup.Enabled = VelratoFinancialStatementsSchemaService.HasPermission("AllowPrepareFinancialStatements", Nothing)
         BtnCashFlowSetup.Enabled = VelratoFinancialStatementsSchemaService.HasPermission("AllowPrepareFinancialStatements", Nothing)
@@ -66,7 +66,7 @@ Partial Public Class FrmFinancialStatements
         BtnImport.Enabled = Not singleBranch AndAlso issueID = 0 AndAlso VelratoFinancialStatementsSchemaService.HasPermission("AllowPrepareFinancialStatements", Nothing)
         ' Official printing needs an Approved or Revised issue and is not restricted by branch
         ' scope.
-        BtnPrintOfficial.Enabled = issueID <> 0 AndAlso (status = VelratoFinancialIssueStatus.Approved OrElse status = VelratoFinancialIssueStatus.Revised)
+        BtnPrintOfficial.Enabled = issueID <> 0 AndAlso (status = SilaFinancialIssueStatus.Approved OrElse status = SilaFinancialIssueStatus.Revised)
         BtnPrintDraft.Enabled = _currentPackage IsNot Nothing AndAlso Not singleBranch
         BtnExport.Enabled = _currentPackage IsNot Nothing
         ' A saved issue keeps its own scale, so the scale can be changed only while no issue is
@@ -156,13 +156,13 @@ Partial Public Class FrmFinancialStatements
     End Function
 
     Private Sub BtnPrintDraft_Click(sender As Object, e As EventArgs) Handles BtnPrintDraft.Click
-        If _currentPackage IsNot Nothing Then VelratoFinancialStatementsPrintService.ShowPackage(_currentPackage, CurrentPeriodRow(), True, Me)
+        If _currentPackage IsNot Nothing Then SilaFinancialStatementsPrintService.ShowPackage(_currentPackage, CurrentPeriodRow(), True, Me)
     End Sub
 
     Private Sub BtnPrintOfficial_Click(sender As Object, e As EventArgs) Handles BtnPrintOfficial.Click
         ' The issue is re-checked at click time, even though the button is already disabled
         ' without one.
-        If _currentPackage IsNot Nothing AndAlso CurrentIssueID() <> 0 Then VelratoFinancialStatementsPrintService.ShowPackage(_currentPackage, CurrentPeriodRow(), False, Me)
+        If _currentPackage IsNot Nothing AndAlso CurrentIssueID() <> 0 Then SilaFinancialStatementsPrintService.ShowPackage(_currentPackage, CurrentPeriodRow(), False, Me)
     End Sub
 
     Private Sub StatementView_RowStyle(sender As Object, e As RowStyleEventArgs) Handles ViewPosition.RowStyle, ViewPerformance.RowStyle, ViewEquity.RowStyle, ViewCash.RowStyle
@@ -192,7 +192,7 @@ Partial Public Class FrmFinancialStatements
         ' Negative indexes are not data rows and keep their default text.
         If e.ListSourceRowIndex < 0 Then Exit Sub
         If e.Column Is CashLine Then
-            e.DisplayText = VelratoFinancialStatementsPrintService.PlainCaption(Convert.ToString(e.Value))
+            e.DisplayText = SilaFinancialStatementsPrintService.PlainCaption(Convert.ToString(e.Value))
         ElseIf (e.Column Is CashCurrent OrElse e.Column Is CashComparative) AndAlso Convert.ToString(ViewCash.GetListSourceRowCellValue(e.ListSourceRowIndex, "RowKind")) = "Header" Then
             e.DisplayText = ""
         End If

@@ -63,7 +63,7 @@ Partial Public Class FrmFinancialVoucher
     Private Function AccountSearchContext(mainAccount As Boolean) As String
         ' Invariant culture keeps the numeric parts the same under any UI culture. The null
         ' character separates the connection string from the "|"-joined fields.
-        Return ConnectionString & vbNullChar & CurrentUserNo.ToString(CultureInfo.InvariantCulture) & "|" & SilaWorkspaceAuthorizationService.CurrentPermissionIdentity() & "|" & SilaWorkspaceAuthorizationService.CurrentScopeIdentity() & "|" & SelectedSheetId().ToString(CultureInfo.InvariantCulture) & "|" & BookAccountSetting(If(mainAccount, "EsalTreeID_ma", "EsalTreeID_da")).ToString(CultureInfo.InvariantCulture) & "|" & mainAccount.ToString() & "|" & SilaPartyLinkService.Active().ToString()
+        Return ConnectionString & vbNullChar & CurrentUserNo.ToString(CultureInfo.InvariantCulture) & "|" & VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity() & "|" & VelratoWorkspaceAuthorizationService.CurrentScopeIdentity() & "|" & SelectedSheetId().ToString(CultureInfo.InvariantCulture) & "|" & BookAccountSetting(If(mainAccount, "EsalTreeID_ma", "EsalTreeID_da")).ToString(CultureInfo.InvariantCulture) & "|" & mainAccount.ToString() & "|" & VelratoPartyLinkService.Active().ToString()
     End Function
 
     Private Sub PrepareAccountSearch(picker As FrmSearchTree, mainAccount As Boolean, context As String, initialText As String)

@@ -96,7 +96,7 @@ Partial Public Class FrmFinancialVoucher
             Function() New VelratoDocumentClassificationIdentity("financialtxn", _txnId, SelectedSheetId()),
             AddressOf ClassificationReadOnlyReason, Nothing,
             New Control() {FinancialTxnIdEditor, BookEditor, BtnWaithigEsalMesg, DonDocumentLable, DeletedDocumentLable})
-        VelratoPendingDocumentWatermark.Attach(LinesGrid, Function() BtnWaithigEsalMesg.Visible, New Control() {BtnWaithigEsalMesg})
+        SilaPendingDocumentWatermark.Attach(LinesGrid, Function() BtnWaithigEsalMesg.Visible, New Control() {BtnWaithigEsalMesg})
         VelratoDocumentStateMark.Attach(Me, LinesGrid, HeaderLabel, New Control() {DeletedDocumentLable, DonDocumentLable, BtnWaithigEsalMesg})
         Try
             VelratoWorkspaceThemeHelper.ApplySemanticBackground(MainAccountEditor, VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, VelratoWorkspaceThemeHelper.SuccessColor, 0.18F))
@@ -174,7 +174,7 @@ Partial Public Class FrmFinancialVoucher
         Dim connectionText As String = ConnectionString
         Using connection As New SqlConnection(connectionText)
             connection.Open()
-            _baseCurrencyId = VelratoAccountTransactionService.BaseCurrencyId(connection, Nothing)
+            _baseCurrencyId = SilaAccountTransactionService.BaseCurrencyId(connection, Nothing)
             ' CONVERT to bigint keeps CurrID as Int64. Rows with a null Del count as not deleted.
             Using adapter As New SqlDataAdapter("SELECT CONVERT(bigint,CurrID) AS CurrID, ISNULL(CurrName,N'') AS CurrName FROM dbo.TblCurrency WHERE ISNULL(Del,0)<>1 ORDER BY CurrID", connection)
                 _currencies = New DataTable()
@@ -209,7 +209,7 @@ Partial Public Class FrmFinancialVoucher
             _canCreateBook = False
         End Try
         Try
-            _categories = VelratoAccountTransactionService.LoadCategories(connectionText)
+            _categories = SilaAccountTransactionService.LoadCategories(connectionText)
         Catch ex As Exception
             _categories = New DataTable()
         End Try
@@ -329,7 +329,7 @@ Partial Public Class FrmFinancialVoucher
         Dim bookBranch As Long = SelectedBookBranchId()
         ' The book's branch is used only when it is positive, a branch session is active and that
         ' book is allowed. Otherwise the session branch is used.
-        If bookBranch > 0 AndAlso VelratoBranchSession.Active() AndAlso VelratoBranchScope.BookAllowed(bookBranch) Then
+        If bookBranch > 0 AndAlso SilaBranchSession.Active() AndAlso VelratoBranchScope.BookAllowed(bookBranch) Then
             branchId = bookBranch
         Else
             branchId = SessionBranchId
@@ -526,7 +526,7 @@ Partial Public Class FrmFinancialVoucher
             Globalization.NumberStyles.AllowTrailingWhite Or Globalization.NumberStyles.AllowLeadingSign Or
             Globalization.NumberStyles.AllowDecimalPoint Or Globalization.NumberStyles.AllowThousands,
             Globalization.CultureInfo.CurrentCulture, amount) Then Return True
-        Return VelratoDecimalExpression.TryCalculate(expression, amount, errorText)
+        Return SilaDecimalExpression.TryCalculate(expression, amount, errorText)
     End Function
 
     ''' <summary>

@@ -186,7 +186,7 @@ Partial Public Class FrmFinancialVoucher
 
     Private Function BuildDraft() As SilaFinancialTxnDraft
         Dim draft As New SilaFinancialTxnDraft With {
-            .DocumentClassification = If(VelratoDocumentClassification.LabelEnabled() _
+            .DocumentClassification = If(SilaDocumentClassification.LabelEnabled() _
                                          , ClassificationEditor.Level _
                                          , CType(Nothing, SilaDocumentClassificationLevel?))
         }
@@ -213,7 +213,7 @@ Partial Public Class FrmFinancialVoucher
         For Each row In UserLines()
             ' السطر الفارغ الافتراضي/الإضافة الفارغة المتروكة لا تُحسب عند الحفظ.
             If IsBlankLine(row) Then Continue For
-            draft.Lines.Add(New VelratoFinancialTxnLine() With {
+            draft.Lines.Add(New SilaFinancialTxnLine() With {
                 .TreeID = LongOf(row, "TreeID"),
                 .TreeName = Convert.ToString(row("TreeName"), CultureInfo.InvariantCulture),
                 .PendingPartyID = LongOf(row, "PendingPartyID"),

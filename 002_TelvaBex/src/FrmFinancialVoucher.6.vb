@@ -415,7 +415,7 @@ Partial Public Class FrmFinancialVoucher
             ReminderTime.EditValue = If(draft.ReminderTime.HasValue, CObj(Date.Today.Add(draft.ReminderTime.Value)), Nothing)
             ReminderNote.EditValue = If(draft.ReminderNote, "")
             _lines.Rows.Clear()
-            For Each line As VelratoFinancialTxnLine In draft.Lines
+            For Each line As SilaFinancialTxnLine In draft.Lines
                 Dim row As DataRow = NewLine()
                 row("TreeID") = line.TreeID
                 row("TreeName") = CleanName(line.TreeName)

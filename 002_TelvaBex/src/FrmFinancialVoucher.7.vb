@@ -218,7 +218,7 @@ Partial Public Class FrmFinancialVoucher
             ' A token is created only when none exists, so a retried create sends the same token.
             ' It is cleared once the voucher has an id.
             If creating AndAlso _saveToken = Guid.Empty Then _saveToken = Guid.NewGuid()
-            result = SilaFinancialTxnService.Save(ConnectionString, BuildDraft(), CurrentUserNo, False, SessionBranchId,
+            result = VelratoFinancialTxnService.Save(ConnectionString, BuildDraft(), CurrentUserNo, False, SessionBranchId,
                 SilaFinancialTxnRights.ForMutation(ConnectionString, CurrentUserNo), creating)
 
             If Not result.Succeeded Then
@@ -258,7 +258,7 @@ Partial Public Class FrmFinancialVoucher
             StatusLabel.Text = If(creating, "حُفظ السند رقم " & result.DocumentNo & " معلّقًا.", "حُفظ التعديل.")
             Return Not _dirty
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "FrmFinancialVoucher.AutoSave", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "FrmFinancialVoucher.AutoSave", "", Nothing)
             StatusLabel.Text = "لم يُحفظ السند تلقائيًا؛ اضغط حفظ المستند."
             Return False
         Finally
@@ -316,11 +316,11 @@ Partial Public Class FrmFinancialVoucher
             ' every other case the draft is saved, with approval passed as a flag.
             If _txnId > 0 AndAlso approve AndAlso Not _dirty AndAlso _isPending Then
                 ' سند معلّق لا تغيير فيه: الاعتماد وحده.
-                result = SilaFinancialTxnService.Approve(ConnectionString, SelectedSheetId(), _txnId, CurrentUserNo)
+                result = VelratoFinancialTxnService.Approve(ConnectionString, SelectedSheetId(), _txnId, CurrentUserNo)
             Else
                 ' جديد أو تعديل.
                 If _txnId <= 0 AndAlso _saveToken = Guid.Empty Then _saveToken = Guid.NewGuid()
-                result = SilaFinancialTxnService.Save(ConnectionString, BuildDraft(), CurrentUserNo, approve,
+                result = VelratoFinancialTxnService.Save(ConnectionString, BuildDraft(), CurrentUserNo, approve,
                                                       SessionBranchId)
             End If
             _busy = False
@@ -367,7 +367,7 @@ Partial Public Class FrmFinancialVoucher
             Return
         End If
 
-        RunAction(Function() SilaFinancialTxnService.Unapprove(ConnectionString, SelectedSheetId(), _txnId, CurrentUserNo))
+        RunAction(Function() VelratoFinancialTxnService.Unapprove(ConnectionString, SelectedSheetId(), _txnId, CurrentUserNo))
     End Sub
 
     ''' <summary>فتح القفل ثم التعليق؛ يُرجَّع القفل لو فشل التعليق.</summary>
@@ -377,18 +377,18 @@ Partial Public Class FrmFinancialVoucher
         Dim sheetId As Long = SelectedSheetId()
         Dim txnId As Long = _txnId
         Dim userId As Long = CurrentUserNo
-        Dim result As SilaFinancialTxnResult = SilaFinancialTxnService.Unlock(ConnectionString, sheetId, txnId, userId)
+        Dim result As SilaFinancialTxnResult = VelratoFinancialTxnService.Unlock(ConnectionString, sheetId, txnId, userId)
         If Not result.Succeeded Then Return result
 
         ' From this point the voucher is already unlocked. Any failure afterwards must reload the
         ' form so it shows the real lock state.
         _reloadOnFailure = True
-        Dim unapproved As SilaFinancialTxnResult = SilaFinancialTxnService.Unapprove(ConnectionString, sheetId, txnId, userId)
+        Dim unapproved As SilaFinancialTxnResult = VelratoFinancialTxnService.Unapprove(ConnectionString, sheetId, txnId, userId)
         If unapproved.Succeeded Then Return unapproved
 
         ' If unapproving fails, the lock is put back. If relocking also fails, the message tells
         ' the user the voucher was left unlocked.
-        If Not SilaFinancialTxnService.Lock(ConnectionString, sheetId, txnId, userId).Succeeded Then
+        If Not VelratoFinancialTxnService.Lock(ConnectionString, sheetId, txnId, userId).Succeeded Then
             unapproved.Message = unapproved.Message & " بقي السند مفتوح القفل."
         End If
         Return unapproved
@@ -399,7 +399,7 @@ Partial Public Class FrmFinancialVoucher
             StatusLabel.Text = "احفظ تعديلاتك أولًا ثم اقفل السند."
             Return
         End If
-        RunAction(Function() SilaFinancialTxnService.Lock(ConnectionString, SelectedSheetId(), _txnId, CurrentUserNo))
+        RunAction(Function() VelratoFinancialTxnService.Lock(ConnectionString, SelectedSheetId(), _txnId, CurrentUserNo))
     End Sub
 
     Private Sub AttachVoucherLockMenu(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -419,7 +419,7 @@ Partial Public Class FrmFinancialVoucher
                 StatusLabel.Text = "السند مقفل، وليست لديك صلاحية فتح قفل «سند مالي»."
                 Return
             End If
-            RunAction(Function() SilaFinancialTxnService.Unlock(ConnectionString, SelectedSheetId(), _txnId, CurrentUserNo))
+            RunAction(Function() VelratoFinancialTxnService.Unlock(ConnectionString, SelectedSheetId(), _txnId, CurrentUserNo))
         End If
     End Sub
 
@@ -430,7 +430,7 @@ Partial Public Class FrmFinancialVoucher
                                                True) Then Return
         If XtraMessageBox.Show(Me, "هل تحذف «سند مالي» رقم " & DocumentNoEditor.Text & "؟ يخرج أثره من الأرصدة.",
                                Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) <> DialogResult.Yes Then Return
-        RunAction(Function() SilaFinancialTxnService.Delete(ConnectionString, SelectedSheetId(), _txnId, CurrentUserNo))
+        RunAction(Function() VelratoFinancialTxnService.Delete(ConnectionString, SelectedSheetId(), _txnId, CurrentUserNo))
     End Sub
 
     Private Sub ArchiveClick(sender As Object, e As EventArgs) Handles BtnArsheef.Click
@@ -539,7 +539,7 @@ Partial Public Class FrmFinancialVoucher
             StatusLabel.Text = "هذا سند جديد؛ لا سند بعده. «السابق» يعرض آخر سند في الدفتر."
             Return
         End If
-        Dim nextId As Long = SilaFinancialTxnService.Navigate(ConnectionString, SelectedSheetId(), _txnId, direction, SessionBranchId)
+        Dim nextId As Long = VelratoFinancialTxnService.Navigate(ConnectionString, SelectedSheetId(), _txnId, direction, SessionBranchId)
         If nextId <= 0 Then
             StatusLabel.Text = If(direction < 0, "لا يوجد سند قبل هذا في الدفتر.", "لا يوجد سند بعد هذا في الدفتر.")
             Return
@@ -554,7 +554,7 @@ Partial Public Class FrmFinancialVoucher
         Using frm As New FrmSearch
             Try
                 ' The branch filter is added only when the session has a branch.
-                Dim branchCondition As String = If(SessionBranchId > 0, SilaBranchScope.BookCondition("BranchID").TrimEnd(), "")
+                Dim branchCondition As String = If(SessionBranchId > 0, VelratoBranchScope.BookCondition("BranchID").TrimEnd(), "")
                 frm.Query = "SELECT FinancialTxnID AS i, FinancialTxnID AS no, " &
                             "ISNULL(DocumentNo,N'') + CASE WHEN ISNULL(Del,0)=1 THEN N' — مستند محذوف — ' " &
                             "ELSE N' - ' END + ISNULL(Note,N'') AS name, " &
@@ -588,7 +588,7 @@ Partial Public Class FrmFinancialVoucher
             Dim attempt As Integer = 1
             Do
                 Dim bookName As String = If(attempt = 1, DefaultBookName, "دفتر السندات المالية " & attempt.ToString(CultureInfo.InvariantCulture))
-                result = SilaFinancialTxnService.CreateBook(ConnectionString, bookName, CurrentUserNo)
+                result = VelratoFinancialTxnService.CreateBook(ConnectionString, bookName, CurrentUserNo)
                 If result.Succeeded OrElse result.Code <> "NAME" Then Exit Do
                 attempt += 1
             Loop While attempt <= 9
@@ -600,7 +600,7 @@ Partial Public Class FrmFinancialVoucher
             ' The book list is rebound under _loading so the selection change is not treated as a
             ' user edit.
             _loading = True
-            SetBooks(SilaFinancialTxnService.LoadBooks(ConnectionString, CurrentUserNo, SessionBranchId))
+            SetBooks(VelratoFinancialTxnService.LoadBooks(ConnectionString, CurrentUserNo, SessionBranchId))
             BookEditor.EditValue = result.SheetID
             _loading = False
             ' الحساب الرئيسي المختار يبقى في السند الجديد.

@@ -606,7 +606,7 @@ Partial Class FrmFinancialVoucher
         Me.BtnVoucherPostingAction.Dock = System.Windows.Forms.DockStyle.Right
         Me.BtnVoucherPostingAction.ImageOptions.ImageToTextAlignment = DevExpress.XtraEditors.ImageAlignToText.LeftCenter
         Me.BtnVoucherPostingAction.ImageOptions.ImageToTextIndent = 4
-        VelratoDocumentActionVisuals.ApplyIcon(Me.BtnVoucherPostingAction, True, 32)
+        SilaDocumentActionVisuals.ApplyIcon(Me.BtnVoucherPostingAction, True, 32)
         Me.BtnVoucherPostingAction.Margin = New System.Windows.Forms.Padding(4, 1, 4, 1)
         Me.BtnVoucherPostingAction.ShowFocusRectangle = DevExpress.Utils.DefaultBoolean.True
         Me.BtnVoucherPostingAction.Size = New System.Drawing.Size(145, 41)

@@ -216,7 +216,7 @@ Public Class FrmFiscalYearClosingActionInput
     Private Sub FrmFiscalYearClosingActionInput_KeyDown(sender As Object, e As Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         ' Esc closes as Cancel only with no modifier keys and only when SilaEscClose.ShouldClose
         ' agrees. KeyPreview lets the form see the key before the focused editor.
-        If e.KeyCode = Windows.Forms.Keys.Escape AndAlso e.Modifiers = Windows.Forms.Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        If e.KeyCode = Windows.Forms.Keys.Escape AndAlso e.Modifiers = Windows.Forms.Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             DialogResult = Windows.Forms.DialogResult.Cancel
             Close()

@@ -77,7 +77,7 @@ Partial Public Class FrmFiscalYearClosingWizard
         failure.Rows.Add("TECHNICAL_FAILURE", "فحص الإقفال", "فشل تقني", True, 2, False,
                          SilaFiscalYearOpeningModeText.NormalizeHistoricalText(ex.Message))
         GridSteps.DataSource = failure
-        SetStatus(SilaFailureDiagnostics.CustomerFailureMessage(
+        SetStatus(VelratoFailureDiagnostics.CustomerFailureMessage(
                       ex, "FrmFiscalYearClosingWizard.AnalyzeAsync",
                       "الفحص الحالي: " & CurrentModeText() & " — " & ex.Message),
                   Color.Maroon)
@@ -123,11 +123,11 @@ Partial Public Class FrmFiscalYearClosingWizard
 
         Dim permitted As Boolean
         If mode = SilaFiscalYearClosingMode.SeparateDatabase Then
-            permitted = SilaFinancialStatementsSchemaService.HasPermission("AllowFiscalYearRollover", Nothing)
+            permitted = VelratoFinancialStatementsSchemaService.HasPermission("AllowFiscalYearRollover", Nothing)
         ElseIf mode = SilaFiscalYearClosingMode.ZeroOnly Then
-            permitted = SilaFinancialStatementsSchemaService.HasPermission("AllowFiscalYearZeroOnly", Nothing)
+            permitted = VelratoFinancialStatementsSchemaService.HasPermission("AllowFiscalYearZeroOnly", Nothing)
         Else
-            permitted = SilaFinancialStatementsSchemaService.HasPermission("AllowSameDatabaseClose", Nothing)
+            permitted = VelratoFinancialStatementsSchemaService.HasPermission("AllowSameDatabaseClose", Nothing)
         End If
 
         _permissionCache(mode) = permitted
@@ -487,7 +487,7 @@ Partial Public Class FrmFiscalYearClosingWizard
         Else
             e.Appearance.ForeColor = Color.DarkGreen
         End If
-        SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+        VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
     End Sub
 
     ''' <summary>
@@ -509,8 +509,8 @@ Partial Public Class FrmFiscalYearClosingWizard
             table = Await Task.Run(Function() As DataTable
                                        ' A non-empty result from EnsureSchema is treated as
                                        ' failure, and no periods are loaded.
-                                       If SilaFinancialStatementsSchemaService.EnsureSchema(Nothing) <> "" Then Return Nothing
-                                       Return SilaFinancialStatementsSchemaService.LoadPeriods(Nothing)
+                                       If VelratoFinancialStatementsSchemaService.EnsureSchema(Nothing) <> "" Then Return Nothing
+                                       Return VelratoFinancialStatementsSchemaService.LoadPeriods(Nothing)
                                    End Function)
         Catch
             table = Nothing

@@ -28,7 +28,7 @@ Partial Public Class FrmFiscalYearClosingWizard
 
     Private Async Sub BtnReopenArchive_Click(sender As Object, e As ItemClickEventArgs) Handles BtnReopenArchive.ItemClick
         Dim ArchiveName$, Reason$
-        Using dlg = New FrmFiscalYearClosingActionInput() With {.InputKind = VelratoFiscalYearClosingActionInputKind.ReopenArchive, .DefaultArchiveDatabaseName = ArchiveDatabaseName.Text.Trim()}
+        Using dlg = New FrmFiscalYearClosingActionInput() With {.InputKind = SilaFiscalYearClosingActionInputKind.ReopenArchive, .DefaultArchiveDatabaseName = ArchiveDatabaseName.Text.Trim()}
             If dlg.ShowDialog(Me) <> DialogResult.OK Then Return
             ' Inputs are copied out before Using disposes the dialog. Cancelling returns before
             ' any service call is made.
@@ -48,7 +48,7 @@ Partial Public Class FrmFiscalYearClosingWizard
 
     Private Async Sub BtnBuildAdjustment_Click(sender As Object, e As ItemClickEventArgs) Handles BtnBuildAdjustment.ItemClick
         Dim RolloverID&, ApprovedIssueID&
-        Using dlg = New FrmFiscalYearClosingActionInput() With {.InputKind = VelratoFiscalYearClosingActionInputKind.BuildPriorYearAdjustment}
+        Using dlg = New FrmFiscalYearClosingActionInput() With {.InputKind = SilaFiscalYearClosingActionInputKind.BuildPriorYearAdjustment}
             If dlg.ShowDialog(Me) <> DialogResult.OK Then Return
             RolloverID = dlg.RolloverID
             ApprovedIssueID = dlg.ApprovedIssueID
@@ -75,7 +75,7 @@ Partial Public Class FrmFiscalYearClosingWizard
 
     Private Async Sub BtnPostAdjustment_Click(sender As Object, e As ItemClickEventArgs) Handles BtnPostAdjustment.ItemClick
         Dim AdjustmentID&
-        Using dlg = New FrmFiscalYearClosingActionInput() With {.InputKind = VelratoFiscalYearClosingActionInputKind.PostPriorYearAdjustment}
+        Using dlg = New FrmFiscalYearClosingActionInput() With {.InputKind = SilaFiscalYearClosingActionInputKind.PostPriorYearAdjustment}
             If dlg.ShowDialog(Me) <> DialogResult.OK Then Return
             AdjustmentID = dlg.AdjustmentID
         End Using

@@ -129,8 +129,8 @@ Partial Public Class FrmFixedAssetCard
     Private Sub AccountName_ButtonClick(sender As Object, e As Controls.ButtonPressedEventArgs) Handles AssetTreeName.ButtonClick, AccumDepTreeName.ButtonClick, DepExpenseTreeName.ButtonClick, GainTreeName.ButtonClick, LossTreeName.ButtonClick, InventoryTreeName.ButtonClick
         ' The delete button goes through the Delete-key handler, so clicking and pressing Delete
         ' clear the editor the same way.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             AccountName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
@@ -259,8 +259,8 @@ Partial Public Class FrmFixedAssetCard
     End Sub
 
     Private Sub LookupName_ButtonClick(sender As Object, e As Controls.ButtonPressedEventArgs) Handles FixedAssetTypeName.ButtonClick, ParentAssetName.ButtonClick, TreeCostName.ButtonClick, StoreName.ButtonClick, UnitName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             LookupName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
         Else
             PickLookup(CType(sender, DevExpress.XtraEditors.ComboBoxEdit))

@@ -43,7 +43,7 @@ Public Class FrmFixedAssetDisposal
         Dim proceeds As Decimal = FendaTraedAssetUiSupport.DecValue(ProceedsAmount)
         Dim proceedsTree As Long = FendaTraedAssetUiSupport.LongValue(ProceedsTreeID)
         ' The classification level is sent only when labels are enabled; otherwise -1 is passed.
-        Dim res As FendaTraedAssetPostResult = FendaTraedAssetPostingService.PostDirectSale(id, saleDateValue, proceeds, proceedsTree, SaleNote.Text, If(VelratoDocumentClassification.LabelEnabled(), CInt(ClassificationEditor.Level), -1))
+        Dim res As FendaTraedAssetPostResult = FendaTraedAssetPostingService.PostDirectSale(id, saleDateValue, proceeds, proceedsTree, SaleNote.Text, If(SilaDocumentClassification.LabelEnabled(), CInt(ClassificationEditor.Level), -1))
         If Not res.Success Then
             FrmVelratoErrorDetails.ShowResultFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", res.ErrorMessage, "FrmFixedAssetDisposal.BtnPost_Click", Me, MessageBoxIcon.Exclamation)
             Exit Sub

@@ -11,10 +11,10 @@ Partial Public Class FrmFixedAssetInventoryTransfer
     ''' LookupName handlers used by the other lookups.
     ''' </summary>
     Private Sub EnsureItemPickerEditors()
-        SilaItemPickerEditorSupport.Attach(ItemName,
+        VelratoItemPickerEditorSupport.Attach(ItemName,
             Sub() PickLookup(ItemName),
             Sub() FendaTraedAssetUiSupport.ClearLookupEditor(ItemID, ItemName))
-        SilaItemPickerEditorSupport.Attach(AssetToInventoryItemName,
+        VelratoItemPickerEditorSupport.Attach(AssetToInventoryItemName,
             Sub() PickLookup(AssetToInventoryItemName),
             Sub() FendaTraedAssetUiSupport.ClearLookupEditor(AssetToInventoryItemID, AssetToInventoryItemName))
     End Sub
@@ -172,8 +172,8 @@ Partial Public Class FrmFixedAssetInventoryTransfer
     ''' the keyboard in HandleAccountEditorKeyDown.
     ''' </summary>
     Private Sub AccountName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles AssetTreeName.ButtonClick, AccumDepTreeName.ButtonClick, DepExpenseTreeName.ButtonClick, GainTreeName.ButtonClick, LossTreeName.ButtonClick, InventoryTreeName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             AccountName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -306,8 +306,8 @@ Partial Public Class FrmFixedAssetInventoryTransfer
     ''' goes through HandleLookupEditorKeyDown.
     ''' </summary>
     Private Sub LookupName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles FixedAssetTypeName.ButtonClick, StoreName.ButtonClick, AssetToInventoryName.ButtonClick, AssetToInventoryStoreName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             LookupName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If

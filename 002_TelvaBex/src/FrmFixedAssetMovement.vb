@@ -217,7 +217,7 @@ Public Class FrmFixedAssetMovement
                                                     FendaTraedAssetUiSupport.LongValue(QaidID), FendaTraedAssetUiSupport.LongValue(FatoraID),
                                                     FendaTraedAssetUiSupport.LongValue(DocumentType),
                                                     FendaTraedAssetUiSupport.LongValue(StoreID), FendaTraedAssetUiSupport.LongValue(ItemID), FendaTraedAssetUiSupport.LongValue(UnitID), FendaTraedAssetUiSupport.LongValue(TreeCostID),
-                                                    isQaid, MovementNote.Text, 0, 0, If(Not VelratoDocumentClassification.LabelEnabled(), -1, CInt(ClassificationEditor.Level)))
+                                                    isQaid, MovementNote.Text, 0, 0, If(Not SilaDocumentClassification.LabelEnabled(), -1, CInt(ClassificationEditor.Level)))
         ' An empty or blank result means success. Inputs are kept after a save, so pressing Save
         ' again calls AddMovement again with the same values.
         If err.Trim = "" Then

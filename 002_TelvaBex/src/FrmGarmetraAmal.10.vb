@@ -305,13 +305,13 @@ Partial Public Class FrmGarmetraAmal
         TreeMelsavel.Text = ""
         If BranchTreeID <= 0 Then Return
 
-        Dim Balance As SilaScopedAccountBalanceResult = Await VelratoScopedAccountBalance.ReadCurrentAsync(OBJ.SQLconn.ConnectionString, BranchTreeID, CurrID, CurrID)
+        Dim Balance As SilaScopedAccountBalanceResult = Await SilaScopedAccountBalance.ReadCurrentAsync(OBJ.SQLconn.ConnectionString, BranchTreeID, CurrID, CurrID)
         ' Only the request that is still the latest may write the result. The form must not be
         ' closing, and the order and branch must be the same ones read before the await. An older
         ' read that finishes late is dropped, so it cannot overwrite a newer balance.
         If Not IsDisposed AndAlso Not Disposing AndAlso RequestVersion = _workOrderBalanceVersion AndAlso
             GarmetraAmalText = GarmetraAmalID.Text AndAlso BranchTreeID = CLng(OBJ.ToDec(TreeID.Text, Nothing)) AndAlso
-            VelratoScopedAccountBalance.IsLocallyCurrent(Balance) Then
+            SilaScopedAccountBalance.IsLocallyCurrent(Balance) Then
             _workOrderBranchBalance = Balance
             TreeMelsavel.ToolTip = Balance.ScopeLabel
             TreeMelsavel.AccessibleDescription = Balance.ScopeLabel

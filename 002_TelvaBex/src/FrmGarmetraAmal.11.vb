@@ -44,7 +44,7 @@ Partial Public Class FrmGarmetraAmal
             If OBJ.ToDec(GarmetraAmalID.Text) = 0 Then Exit Sub
             Dim BillID As Long = OBJ.ToDec(GarmetraAmalID.Text)
             Dim CurrUser As Long = OBJ.ToDec(User)
-            Dim ScopeIdentity As String = SilaWorkspaceAuthorizationService.CurrentScopeIdentity()
+            Dim ScopeIdentity As String = VelratoWorkspaceAuthorizationService.CurrentScopeIdentity()
             ' The form inputs are stamped before any query runs. This stamp is compared after the
             ' await, so a mid-print edit can be detected.
             Dim requestedInputStamp As String = WorkOrderPrintInputStamp()
@@ -142,14 +142,14 @@ Partial Public Class FrmGarmetraAmal
             Dim SumMa As Object = Nothing
             ' An aggregate with no GROUP BY returns exactly one row even when nothing matches, so
             ' Rows(0) below exists. SUM over no rows yields NULL in both columns.
-            Dim SumMaTable = SilaReadOnlyDataLoader.ExecuteDataTableWithConnection(
+            Dim SumMaTable = VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection(
                 "SELECT FORMAT(SUM(ma), 'n3') AS SumMa, SUM(ma) AS __Number_SumMa " &
                 "FROM TblQaidNo a JOIN TblQaid b ON a.QaidID=b.QaidID " &
                 " JOIN TblTree c ON b.TreeID=c.TreeID JOIN TblSheet s ON a.DocumentType=s.SheetID WHERE b.DocumentWait<>1 AND b.Del<>1 AND b.GarmetraAmalID=" & OBJ.ToDec(GarmetraAmalID.Text) & " AND b.GarmetraAmalHarakaType=1", 30, connString, Nothing)
             ' SumMa is parsed back from the 'n3' text. __SumMa keeps the exact decimal used for
             ' the number output and the amount words.
             SumMa = OBJ.ToDec(SumMaTable.Rows(0)("SumMa"))
-            Dim __SumMa As Decimal = SilaNumberOutputOnly.DecimalField(SumMaTable.Rows(0), "__Number_SumMa")
+            Dim __SumMa As Decimal = VelratoNumberOutputOnly.DecimalField(SumMaTable.Rows(0), "__Number_SumMa")
 
             ' SELECT DETAIL TABLE DT3 ####################
             Dim da3 = New SqlClient.SqlDataAdapter("SELECT * FROM TblQaidNo a JOIN TblQaid b ON a.QaidID=b.QaidID " &
@@ -157,20 +157,20 @@ Partial Public Class FrmGarmetraAmal
                 "AND b.QaidID IN (SELECT QaidID FROM TblQaid WHERE GarmetraAmalID=" & OBJ.ToDec(GarmetraAmalID.Text) & " AND GarmetraAmalHarakaType=2)", connString)
 
             Dim SumMa2 As Object = Nothing
-            Dim SumMa2Table = SilaReadOnlyDataLoader.ExecuteDataTableWithConnection(
+            Dim SumMa2Table = VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection(
                 "SELECT FORMAT(SUM(ma), 'n3') AS SumMa, SUM(ma) AS __Number_SumMa " &
                 "FROM TblQaidNo a JOIN TblQaid b ON a.QaidID=b.QaidID " &
                 " JOIN TblTree c ON b.TreeID=c.TreeID JOIN TblSheet s ON a.DocumentType=s.SheetID WHERE b.DocumentWait<>1 AND b.Del<>1 AND b.GarmetraAmalID=" & OBJ.ToDec(GarmetraAmalID.Text) & " AND b.GarmetraAmalHarakaType=2", 30, connString, Nothing)
             SumMa2 = OBJ.ToDec(SumMa2Table.Rows(0)("SumMa"))
-            Dim __SumMa2 As Decimal = SilaNumberOutputOnly.DecimalField(SumMa2Table.Rows(0), "__Number_SumMa")
+            Dim __SumMa2 As Decimal = VelratoNumberOutputOnly.DecimalField(SumMa2Table.Rows(0), "__Number_SumMa")
 
 
-            Dim MelsavelFirestTable = SilaReadOnlyDataLoader.ExecuteDataTableWithConnection(
+            Dim MelsavelFirestTable = VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection(
                 "SELECT FORMAT(SUM(ma), 'n3') AS SumMa, SUM(ma) AS __Number_SumMa " &
                 "FROM TblQaidNo a JOIN TblQaid b ON a.QaidID=b.QaidID " &
                 " JOIN TblTree c ON b.TreeID=c.TreeID JOIN TblSheet s ON a.DocumentType=s.SheetID WHERE b.DocumentWait<>1 AND b.Del<>1 AND b.GarmetraAmalID=" & OBJ.ToDec(GarmetraAmalID.Text) & " AND b.GarmetraAmalHarakaType=3", 30, connString, Nothing)
             Dim MelsavelFirest As Object = OBJ.ToDec(MelsavelFirestTable.Rows(0)("SumMa"))
-            Dim __MelsavelFirest As Decimal = SilaNumberOutputOnly.DecimalField(MelsavelFirestTable.Rows(0), "__Number_SumMa")
+            Dim __MelsavelFirest As Decimal = VelratoNumberOutputOnly.DecimalField(MelsavelFirestTable.Rows(0), "__Number_SumMa")
 
             ' All four tables are filled after the scalar totals, each through its own adapter and
             ' connection.
@@ -219,7 +219,7 @@ Partial Public Class FrmGarmetraAmal
                     Dim rpt As New RptGarmetraAmal() : rpt.DataSource = ds ' REPORT
                     Dim FatoraTitel As String = "" : Dim FatoraSubTitel As String = "" : Dim Adress As String = ""
                     Dim FatoraTitel_2 As String = "" : Dim FatoraSubTitel_2 As String = "" : Dim Adress_2 As String = "" : Dim Note As String = "" : Dim LogoSetting As String = ""
-                    Dim dt As DataTable = SilaBranchInfoProvider.ReadInfo(BranchID.Text)
+                    Dim dt As DataTable = VelratoBranchInfoProvider.ReadInfo(BranchID.Text)
                     If Not IsNothing(dt) Then
                         If dt.Rows.Count() > 0 Then
                             FatoraTitel = dt.Rows(0)("Titel").ToString() : FatoraSubTitel = dt.Rows(0)("SubTitel").ToString() : Adress = dt.Rows(0)("Adress").ToString()
@@ -230,7 +230,7 @@ Partial Public Class FrmGarmetraAmal
                             LogoSetting = OBJ.ToDec(dt.Rows(0)("LogoSetting"))
                         End If
                     End If
-                    rpt.Logo.ImageUrl = Application.StartupPath & "\rsc\" & SilaBranchInfoProvider.LogoFile(BranchID.Text)
+                    rpt.Logo.ImageUrl = Application.StartupPath & "\rsc\" & VelratoBranchInfoProvider.LogoFile(BranchID.Text)
                     rpt.Parameters("FatoraTitel").Value = FatoraTitel
                     rpt.Parameters("FatoraSubTitel").Value = FatoraSubTitel
                     rpt.Parameters("Adress").Value = Adress
@@ -315,18 +315,18 @@ Partial Public Class FrmGarmetraAmal
                     If printNumberSnapshot.GetOverride(VelratoNumberKind.Amount) IsNot Nothing Then
                         ' This stays 0 when there are no item rows, matching the earlier fallback.
                         Dim amountCapture As Decimal = Nothing
-                        If ds.Tables("Dt1").Rows.Count > 0 Then amountCapture = SilaNumberOutputOnly.DecimalField(ds.Tables("Dt1").Rows(0), "__Number_CurrFatoraTotal")
+                        If ds.Tables("Dt1").Rows.Count > 0 Then amountCapture = VelratoNumberOutputOnly.DecimalField(ds.Tables("Dt1").Rows(0), "__Number_CurrFatoraTotal")
                         rpt.Parameters("CharTotal").Value = SilaNumberDisplayHooks.AmountWords(printNumberSnapshot, amountCapture, SysCurrName, "جزء", Function(v As Decimal, c As String, p As String) OBJ.NumericStrings(v, c, p))
                         rpt.Parameters("CharTotal_2").Value = SilaNumberDisplayHooks.AmountWords(printNumberSnapshot, __SumMa, SysCurrName, "جزء", Function(v As Decimal, c As String, p As String) OBJ.NumericStrings(v, c, p))
                         rpt.Parameters("CharTotal_3").Value = SilaNumberDisplayHooks.AmountWords(printNumberSnapshot, __SumMa2, SysCurrName, "جزء", Function(v As Decimal, c As String, p As String) OBJ.NumericStrings(v, c, p))
                     End If
                     ' This runs after every parameter is assigned, so the prepared values are the
                     ' final ones.
-                    SilaNumberOutputOnly.Prepare(rpt, printNumberSnapshot, printValues, Nothing)
+                    VelratoNumberOutputOnly.Prepare(rpt, printNumberSnapshot, printValues, Nothing)
                     SilaDocumentStateMark.ApplyToReport(rpt, Me)
                     ' A balance that was dropped for an account mismatch, or that is no longer
                     ' current, is hidden rather than printed.
-                    If printBalance Is Nothing OrElse Not SilaScopedAccountBalance.IsCurrent(printBalance) Then SilaCustomerPrintFields.HideUnavailableBalance(rpt)
+                    If printBalance Is Nothing OrElse Not SilaScopedAccountBalance.IsCurrent(printBalance) Then VelratoCustomerPrintFields.HideUnavailableBalance(rpt)
 
                     ' The document is built before it goes to the viewer, so the preview shows the
                     ' final parameters.
@@ -342,7 +342,7 @@ Partial Public Class FrmGarmetraAmal
                     Dim rpt As New RptGarmetraAmal_PelteZa() : rpt.DataSource = ds ' REPORT
                     Dim FatoraTitel As String = "" : Dim FatoraSubTitel As String = "" : Dim Adress As String = ""
                     Dim FatoraTitel_2 As String = "" : Dim FatoraSubTitel_2 As String = "" : Dim Adress_2 As String = "" : Dim Note As String = "" : Dim LogoSetting As String = ""
-                    Dim dt As DataTable = SilaBranchInfoProvider.ReadInfo(BranchID.Text)
+                    Dim dt As DataTable = VelratoBranchInfoProvider.ReadInfo(BranchID.Text)
                     If Not IsNothing(dt) Then
                         If dt.Rows.Count() > 0 Then
                             FatoraTitel = dt.Rows(0)("Titel").ToString() : FatoraSubTitel = dt.Rows(0)("SubTitel").ToString() : Adress = dt.Rows(0)("Adress").ToString()
@@ -351,7 +351,7 @@ Partial Public Class FrmGarmetraAmal
                             LogoSetting = OBJ.ToDec(dt.Rows(0)("LogoSetting"))
                         End If
                     End If
-                    rpt.Logo.ImageUrl = Application.StartupPath & "\rsc\" & SilaBranchInfoProvider.LogoFile(BranchID.Text)
+                    rpt.Logo.ImageUrl = Application.StartupPath & "\rsc\" & VelratoBranchInfoProvider.LogoFile(BranchID.Text)
                     rpt.Parameters("FatoraTitel").Value = FatoraTitel
                     rpt.Parameters("FatoraSubTitel").Value = FatoraSubTitel
                     rpt.Parameters("Adress").Value = Adress
@@ -426,14 +426,14 @@ Partial Public Class FrmGarmetraAmal
                     }
                     If printNumberSnapshot.GetOverride(VelratoNumberKind.Amount) IsNot Nothing Then
                         Dim amountCapture As Decimal = Nothing
-                        If ds.Tables("Dt1").Rows.Count > 0 Then amountCapture = SilaNumberOutputOnly.DecimalField(ds.Tables("Dt1").Rows(0), "__Number_CurrFatoraTotal")
+                        If ds.Tables("Dt1").Rows.Count > 0 Then amountCapture = VelratoNumberOutputOnly.DecimalField(ds.Tables("Dt1").Rows(0), "__Number_CurrFatoraTotal")
                         rpt.Parameters("CharTotal").Value = SilaNumberDisplayHooks.AmountWords(printNumberSnapshot, amountCapture, SysCurrName, "جزء", Function(v As Decimal, c As String, p As String) OBJ.NumericStrings(v, c, p))
                         rpt.Parameters("CharTotal_2").Value = SilaNumberDisplayHooks.AmountWords(printNumberSnapshot, __SumMa, SysCurrName, "جزء", Function(v As Decimal, c As String, p As String) OBJ.NumericStrings(v, c, p))
                         rpt.Parameters("CharTotal_3").Value = SilaNumberDisplayHooks.AmountWords(printNumberSnapshot, __SumMa2, SysCurrName, "جزء", Function(v As Decimal, c As String, p As String) OBJ.NumericStrings(v, c, p))
                     End If
-                    SilaNumberOutputOnly.Prepare(rpt, printNumberSnapshot, printValues, Nothing)
+                    VelratoNumberOutputOnly.Prepare(rpt, printNumberSnapshot, printValues, Nothing)
                     SilaDocumentStateMark.ApplyToReport(rpt, Me)
-                    If printBalance Is Nothing OrElse Not SilaScopedAccountBalance.IsCurrent(printBalance) Then SilaCustomerPrintFields.HideUnavailableBalance(rpt)
+                    If printBalance Is Nothing OrElse Not SilaScopedAccountBalance.IsCurrent(printBalance) Then VelratoCustomerPrintFields.HideUnavailableBalance(rpt)
 
                     rpt.CreateDocument()
                     FrmReport.docViewer.DocumentSource = rpt

@@ -25,7 +25,7 @@ Partial Public Class FrmGarmetraAmal
     Private Sub AttachWorkOrderBalance(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' The flag keeps a repeated Load from subscribing twice.
         If Not _workOrderBalanceAttached Then
-            AddHandler VelratoBranchSession.WorkBranchChanged, AddressOf WorkOrderBalanceBranchChanged
+            AddHandler SilaBranchSession.WorkBranchChanged, AddressOf WorkOrderBalanceBranchChanged
             _workOrderBalanceAttached = True
         End If
     End Sub
@@ -36,7 +36,7 @@ Partial Public Class FrmGarmetraAmal
     ''' </summary>
     Private Sub DetachWorkOrderBalance(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
         If _workOrderBalanceAttached Then
-            RemoveHandler VelratoBranchSession.WorkBranchChanged, AddressOf WorkOrderBalanceBranchChanged
+            RemoveHandler SilaBranchSession.WorkBranchChanged, AddressOf WorkOrderBalanceBranchChanged
             _workOrderBalanceAttached = False
         End If
     End Sub
@@ -91,12 +91,12 @@ Partial Public Class FrmGarmetraAmal
         VelratoPermissionEvaluator.RevalidateLive()
         ' The branch condition is appended to the read, so an order outside the current branch
         ' scope returns no row and fails the single-row check.
-        Using rows As System.Data.DataTable = VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection(VelratoWorkOrderEditRecordContext.BuildReadQuery(orderID) & VelratoBranchScope.DocumentCondition("a.BranchID"), 30, source, Nothing)
+        Using rows As System.Data.DataTable = VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection(SilaWorkOrderEditRecordContext.BuildReadQuery(orderID) & VelratoBranchScope.DocumentCondition("a.BranchID"), 30, source, Nothing)
             ' Exactly one row is required, and its TreeID must still equal the account the print
             ' was prepared for.
             If rows Is Nothing OrElse rows.Rows.Count <> 1 OrElse CLng(OBJ.ToDec(rows.Rows(0)("TreeID"), Nothing)) <> tree Then Return False
             Dim context As VelratoPermissionContext = Nothing
-            If Not VelratoWorkOrderEditRecordContext.TryCreate(rows.Rows(0), orderID, context) Then Return False
+            If Not SilaWorkOrderEditRecordContext.TryCreate(rows.Rows(0), orderID, context) Then Return False
             Return VelratoPermissionEvaluator.Evaluate("workorders.order.print", context, False).ExecuteAllowed AndAlso IsWorkOrderEditFrameCurrent(orderID, source, actor, scopeIdentity) AndAlso inputStamp = WorkOrderPrintInputStamp()
         End Using
     End Function
@@ -104,11 +104,11 @@ Partial Public Class FrmGarmetraAmal
     Private Sub ApplyWorkOrderBranchBalanceOutput(ByVal report As DevExpress.XtraReports.UI.XtraReport, ByVal balance As SilaScopedAccountBalanceResult, ByVal currencyName As String, ByVal mobileText As String)
         ' A missing, incomplete or no-longer-current balance hides the balance field instead of
         ' printing a figure.
-        If balance Is Nothing OrElse Not balance.IsComplete OrElse Not VelratoScopedAccountBalance.IsCurrent(balance) Then
+        If balance Is Nothing OrElse Not balance.IsComplete OrElse Not SilaScopedAccountBalance.IsCurrent(balance) Then
             VelratoCustomerPrintFields.HideUnavailableBalance(report)
             Return
         End If
-        Dim displayBranchName = VelratoScopedAccountBalance.PrintBranchName(balance)
+        Dim displayBranchName = SilaScopedAccountBalance.PrintBranchName(balance)
         ' The dash separator is added only when there is a branch name, so an empty name leaves no
         ' leading dash.
         If displayBranchName <> "" Then

@@ -16,7 +16,7 @@ Partial Public Class FrmGarmetraAmal
         SilaDocumentStateMark.Attach(Me, GroupControl1, Nothing, DeletedDocumentLable)
         ' An order is read-only only once it has an ID and its state index is 2 or more; a new
         ' order is never locked.
-        SilaDocumentEditState.AttachWithHint(Me,
+        VelratoDocumentEditState.AttachWithHint(Me,
             Function()
                 Return OBJ.ToDec(GarmetraAmalID.Text) > 0 AndAlso GarmetraAmalState.SelectedIndex >= 2
             End Function,
@@ -26,7 +26,7 @@ Partial Public Class FrmGarmetraAmal
         AddHandler GarmetraAmalID.TextChanged, AddressOf RefreshDocumentLifecycleMark
         AddHandler GarmetraAmalState.SelectedIndexChanged, AddressOf RefreshDocumentLifecycleMark
         ClassificationHeader.Visible = SilaDocumentClassification.LabelEnabled()
-        SilaDocumentClassificationBinding.Attach(Me, ClassificationEditor,
+        VelratoDocumentClassificationBinding.Attach(Me, ClassificationEditor,
             Function()
                 ' 7777 is the work-order document type; the same value filters every UPDATE in
                 ' BtnSave_Click and is passed to the quick actions.
@@ -150,7 +150,7 @@ Partial Public Class FrmGarmetraAmal
         Return Not IsDisposed AndAlso Not Disposing AndAlso
             orderID = CLng(OBJ.ToDec(GarmetraAmalID.Text)) AndAlso actor = CLng(OBJ.ToDec(User)) AndAlso
             String.Equals(source, OBJ.SQLconn.ConnectionString, StringComparison.Ordinal) AndAlso
-            String.Equals(scopeIdentity, SilaWorkspaceAuthorizationService.CurrentScopeIdentity(), StringComparison.Ordinal)
+            String.Equals(scopeIdentity, VelratoWorkspaceAuthorizationService.CurrentScopeIdentity(), StringComparison.Ordinal)
     End Function
 
     ''' <summary>
@@ -162,7 +162,7 @@ Partial Public Class FrmGarmetraAmal
         savedOwner = -1I
         savedState = 0D
         If Not IsWorkOrderEditFrameCurrent(orderID, source, actor, scopeIdentity) Then Return False
-        Using records As DataTable = SilaReadOnlyDataLoader.ExecuteDataTableWithConnection(SilaWorkOrderEditRecordContext.BuildReadQuery(orderID), 30, source, Nothing)
+        Using records As DataTable = VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection(SilaWorkOrderEditRecordContext.BuildReadQuery(orderID), 30, source, Nothing)
             ' Zero rows or more than one both reject, and the frame is checked again after the
             ' read.
             If Not IsWorkOrderEditFrameCurrent(orderID, source, actor, scopeIdentity) OrElse records.Rows.Count <> 1 Then Return False
@@ -171,7 +171,7 @@ Partial Public Class FrmGarmetraAmal
             ' state combo on screen.
             If Not SilaWorkOrderEditRecordContext.TryCreate(records.Rows(0), orderID, recordContext) OrElse
                 Not SilaPermissionEvaluator.Evaluate(
-                    "workorders.order." & SilaDocumentStateAction.WorkOrderEditActionFor(
+                    "workorders.order." & VelratoDocumentStateAction.WorkOrderEditActionFor(
                         CDec(OBJ.ToDec(records.Rows(0)("GarmetraAmalState")))).ToLowerInvariant(), recordContext, False).ExecuteAllowed Then
                 Return False
             End If
@@ -283,7 +283,7 @@ Partial Public Class FrmGarmetraAmal
             Dim rowID As Long = OBJ.ToDec(GarmetraAmalID.Text)
             Dim source As String = OBJ.SQLconn.ConnectionString
             Dim authorizedUser As Long = OBJ.ToDec(User)
-            Dim scopeIdentity As String = SilaWorkspaceAuthorizationService.CurrentScopeIdentity()
+            Dim scopeIdentity As String = VelratoWorkspaceAuthorizationService.CurrentScopeIdentity()
             ' This is only a coarse gate. The action matching the stored state is checked later in
             ' TryAuthorizeSavedWorkOrderEdit.
             If Not SilaPermissionEvaluator.CanExecuteResource("workorders.order", "EditDraft", False) AndAlso

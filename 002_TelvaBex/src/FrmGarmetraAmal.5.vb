@@ -38,7 +38,7 @@ Partial Public Class FrmGarmetraAmal
         ' The delete SQL is built first, but nothing runs until BeginWorkOrderDelete agrees. When
         ' it refuses, transactionContext holds the note shown to the user and the record is left
         ' untouched.
-        Dim DeleteTransaction = SilaWorkOrderCardService.DeleteSql(User, Now, OBJ.ToDec(GarmetraAmalID.Text))
+        Dim DeleteTransaction = VelratoWorkOrderCardService.DeleteSql(User, Now, OBJ.ToDec(GarmetraAmalID.Text))
         Dim transactionContext As String = String.Empty
         If Not SilaBranchMode.BeginWorkOrderDelete(OBJ.ToDec(GarmetraAmalID.Text), transactionContext) Then
             SilaBranchMode.ShowNote(Me, transactionContext)
@@ -111,7 +111,7 @@ Partial Public Class FrmGarmetraAmal
 
         SilaGridPrint.PrepareRightToLeft(Link)
         Link.RightToLeftLayout = True
-        SilaReportFrame.Apply(Link, BuildPrintFrame())
+        VelratoReportFrame.Apply(Link, BuildPrintFrame())
 
         PS.ExportOptions.PrintPreview.DefaultFileName = "أوامر العمل"
         FrmReport.docViewer.DocumentSource = Link
@@ -227,8 +227,8 @@ Partial Public Class FrmGarmetraAmal
     Private Sub TreeName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles TreeName.ButtonClick
         ' The delete button is treated as a Delete key press. It is marked first so that the Click
         ' that follows is consumed instead of opening the picker.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
@@ -273,15 +273,15 @@ Partial Public Class FrmGarmetraAmal
     End Sub
 
     Private Sub TreeName_Click(sender As Object, e As EventArgs) Handles TreeName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
         If TreeName.Properties.TextEditStyle <> TextEditStyles.Standard Then
             TreeName_ButtonClick(Nothing, Nothing)
         End If
     End Sub
 
     Private Sub ProjectName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles ProjectName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ProjectName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
@@ -300,13 +300,13 @@ Partial Public Class FrmGarmetraAmal
     End Sub
 
     Private Sub ProjectName_Click(sender As Object, e As EventArgs) Handles ProjectName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
         ProjectName_ButtonClick(Nothing, Nothing)
     End Sub
 
     Private Sub TreeCostName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles TreeCostName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeCostName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
@@ -338,7 +338,7 @@ Partial Public Class FrmGarmetraAmal
     End Sub
 
     Private Sub TreeCostName_Click(sender As Object, e As EventArgs) Handles TreeCostName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
         If TreeCostName.Properties.TextEditStyle <> TextEditStyles.Standard Then TreeCostName_ButtonClick(Nothing, Nothing)
     End Sub
 
@@ -354,7 +354,7 @@ Partial Public Class FrmGarmetraAmal
         ' only one colour applies.
         If Row = 3 Then
             e.Appearance.BackColor = System.Drawing.Color.FromArgb(150, System.Drawing.Color.LightCoral)
-            SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+            VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
             Exit Sub
         Else
             ' Copying BackColor into BackColor2 keeps the row a flat colour with no gradient.
@@ -363,7 +363,7 @@ Partial Public Class FrmGarmetraAmal
 
         If Row = 2 Then
             e.Appearance.BackColor = System.Drawing.Color.MediumSeaGreen
-            SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+            VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
             Exit Sub
         Else
             e.Appearance.BackColor2 = e.Appearance.BackColor
@@ -371,7 +371,7 @@ Partial Public Class FrmGarmetraAmal
 
         If Row = 1 Then
             e.Appearance.BackColor = System.Drawing.Color.FromArgb(150, System.Drawing.Color.Orange)
-            SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+            VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
             Exit Sub
         Else
             e.Appearance.BackColor2 = e.Appearance.BackColor

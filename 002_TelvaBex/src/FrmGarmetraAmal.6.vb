@@ -71,7 +71,7 @@ Partial Public Class FrmGarmetraAmal
 
     Private Sub BtnPrev_Click(sender As Object, e As EventArgs) Handles BtnPrev.Click
         Try
-            Dim TempConditionUField As String = SilaBranchScope.DocumentCondition("BranchID")
+            Dim TempConditionUField As String = VelratoBranchScope.DocumentCondition("BranchID")
             If Not IsNothing(UserDr) AndAlso Not SilaPermissionEvaluator.ShowsOtherUsersDocuments("workorders.order") Then
                 If ProgDr("SystemEdit_Resturant") = 1 Then
                     TempConditionUField &= " AND ( SaveUser=" & User & " OR TreeID IS NOT NULL )"
@@ -109,7 +109,7 @@ Partial Public Class FrmGarmetraAmal
 
     Private Sub BtnNext_Click(sender As Object, e As EventArgs) Handles BtnNext.Click
         Try
-            Dim TempConditionUField As String = SilaBranchScope.DocumentCondition("BranchID")
+            Dim TempConditionUField As String = VelratoBranchScope.DocumentCondition("BranchID")
             If Not IsNothing(UserDr) AndAlso Not SilaPermissionEvaluator.ShowsOtherUsersDocuments("workorders.order") Then
                 If ProgDr("SystemEdit_Resturant") = 1 Then
                     TempConditionUField &= " AND ( SaveUser=" & User & " OR TreeID IS NOT NULL )"

@@ -63,13 +63,13 @@ Partial Public Class FrmGarmetraAmal
             Dim receiptConn As String = OBJ.SQLconn.ConnectionString
             Dim receiptEmployeeID As Long = OBJ.ToDec(User)
             Dim receiptGarmetraAmalID As Long = OBJ.ToDec(GarmetraAmalID.Text)
-            Dim existingReceipt As SilaProductionReceiptResult = Nothing
+            Dim existingReceipt As VelratoProductionReceiptResult = Nothing
             Dim receiptFatoraID As Long
 
             ' An existing receipt is looked up first, so pressing close again reopens that receipt
             ' instead of saving a second one.
             Try
-                existingReceipt = SilaProductionReceiptService.FindReceipt(receiptConn, receiptGarmetraAmalID, receiptEmployeeID)
+                existingReceipt = VelratoProductionReceiptService.FindReceipt(receiptConn, receiptGarmetraAmalID, receiptEmployeeID)
             Catch ex As Exception
                 FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmGarmetraAmal.BtnGarmetraAmalClose_Click", Me, ex.Message, MessageBoxIcon.Error, "")
                 Exit Sub
@@ -127,7 +127,7 @@ Partial Public Class FrmGarmetraAmal
             Try
                 ' The receipt is re-read to get its SheetID, because only the id is at hand after
                 ' saving.
-                existingReceipt = SilaProductionReceiptService.FindReceipt(receiptConn, receiptGarmetraAmalID, receiptEmployeeID)
+                existingReceipt = VelratoProductionReceiptService.FindReceipt(receiptConn, receiptGarmetraAmalID, receiptEmployeeID)
                 If existingReceipt Is Nothing Then Throw New InvalidOperationException("لم يتم العثور على مستند الاستلام.")
 
                 Using f As New FrmFatora()
@@ -142,7 +142,7 @@ Partial Public Class FrmGarmetraAmal
                 ' The receipt is read again after the invoice dialog closes, because approval is
                 ' checked only now. Approved means state 2 with today's close date and a locked
                 ' production group. Otherwise the state is 1 and the close date is cleared.
-                existingReceipt = SilaProductionReceiptService.FindReceipt(receiptConn, receiptGarmetraAmalID, receiptEmployeeID)
+                existingReceipt = VelratoProductionReceiptService.FindReceipt(receiptConn, receiptGarmetraAmalID, receiptEmployeeID)
                 Dim IsApproved As Boolean = existingReceipt IsNot Nothing AndAlso existingReceipt.IsApproved
                 GroupEntaj.Enabled = Not IsApproved
                 GarmetraAmalState.SelectedIndex = If(IsApproved, 2, 1)

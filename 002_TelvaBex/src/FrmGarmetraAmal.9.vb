@@ -15,13 +15,13 @@ Partial Public Class FrmGarmetraAmal
             End If
             Dim CurrentUserNumber As Long = OBJ.ToDec(User, Nothing)
             Dim ConnectionString As String = OBJ.SQLconn.ConnectionString
-            Dim BranchCondition As String = SilaBranchScope.BookCondition("BranchID")
+            Dim BranchCondition As String = VelratoBranchScope.BookCondition("BranchID")
 
             ' A user number of 0 skips the role-group restriction on the books.
             If CurrentUserNumber <> 0 Then
-                BranchCondition &= " AND SheetID IN(SELECT gs.SheetID FROM TblGroupAndSheet gs WHERE gs.GroupNo IN(" & SilaWorkspaceAuthorizationService.RoleGroupNumbersSql(CurrentUserNumber) & "))"
+                BranchCondition &= " AND SheetID IN(SELECT gs.SheetID FROM TblGroupAndSheet gs WHERE gs.GroupNo IN(" & VelratoWorkspaceAuthorizationService.RoleGroupNumbersSql(CurrentUserNumber) & "))"
             End If
-            Dim BooksData As DataTable = OBJ.GetDataTable("SELECT SheetID,SheetName,BranchID FROM TblSheet WHERE ISNULL(Del,0)<>1 AND DocumentType=16" & BranchCondition & SilaInvoiceStartupCache.BookOrderBy("BranchID", "SheetID"))
+            Dim BooksData As DataTable = OBJ.GetDataTable("SELECT SheetID,SheetName,BranchID FROM TblSheet WHERE ISNULL(Del,0)<>1 AND DocumentType=16" & BranchCondition & VelratoInvoiceStartupCache.BookOrderBy("BranchID", "SheetID"))
             If BooksData Is Nothing OrElse BooksData.Rows.Count = 0 Then
                 XtraMessageBox.Show("لا يوجد دفتر استلام إنتاج متاح لهذا المستخدم.", "استلام الإنتاج", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Return 0
@@ -34,7 +34,7 @@ Partial Public Class FrmGarmetraAmal
                 Using Search As New FrmSearch
                     ' This uses the same filter and order as BooksData, so the chooser lists the
                     ' same books.
-                    Search.Query = "SELECT SheetID AS i,SheetID AS no,SheetName AS name FROM TblSheet WHERE ISNULL(Del,0)<>1 AND DocumentType=16" & BranchCondition & SilaInvoiceStartupCache.BookOrderBy("BranchID", "SheetID")
+                    Search.Query = "SELECT SheetID AS i,SheetID AS no,SheetName AS name FROM TblSheet WHERE ISNULL(Del,0)<>1 AND DocumentType=16" & BranchCondition & VelratoInvoiceStartupCache.BookOrderBy("BranchID", "SheetID")
                     Search.GridView1.Columns.ColumnByName("colName").Caption = "اسم الدفتر"
                     Search.Height = 400
                     Search.Text = "اختيار دفتر استلام الإنتاج"
@@ -52,11 +52,11 @@ Partial Public Class FrmGarmetraAmal
                 If SelectedDataRows.Length > 0 Then
                     ' A NULL BranchID is passed as 0.
                     Dim SheetBranchNumber As Long = If(IsDBNull(SelectedDataRows(0)("BranchID")), 0, OBJ.ToDec(SelectedDataRows(0)("BranchID"), Nothing))
-                    SilaBranchBookNotice.ShowOnce(Me, SheetNumber, SheetBranchNumber, SaveStatus, Nothing)
+                    VelratoBranchBookNotice.ShowOnce(Me, SheetNumber, SheetBranchNumber, SaveStatus, Nothing)
                 End If
             Catch
             End Try
-            Dim Request As New SilaProductionReceiptRequest() With {
+            Dim Request As New VelratoProductionReceiptRequest() With {
                 .SheetID = SheetNumber,
                 .WorkOrderID = OBJ.ToDec(GarmetraAmalID.Text, Nothing),
                 .TreeID = OBJ.ToDec(TreeDr("TreeID_TahtAltashgelCost"), Nothing),
@@ -87,7 +87,7 @@ Partial Public Class FrmGarmetraAmal
                 End If
                 Request.ExpiryDate = SlahiaDate
             End If
-            Dim Result As SilaProductionReceiptResult = SilaProductionReceiptService.CreateDraft(ConnectionString, Request, Nothing)
+            Dim Result As VelratoProductionReceiptResult = VelratoProductionReceiptService.CreateDraft(ConnectionString, Request, Nothing)
 
             ' When Result.WasExisting is set, no message is shown, but its FatoraID is still
             ' returned.

@@ -20,7 +20,7 @@ Partial Public Class FrmGarmetraAmalHaraka
         ColumnPlan().PreparePrint(link)
         link.RightToLeftLayout = True
         ' The frame is applied after the right-to-left layout has been set on the link.
-        SilaReportFrame.Apply(link, BuildPrintFrame(company))
+        VelratoReportFrame.Apply(link, BuildPrintFrame(company))
         ' This name is offered when the preview is exported to a file.
         printingSystem.ExportOptions.PrintPreview.DefaultFileName = "حركة أوامر العمل"
         Return link
@@ -71,10 +71,10 @@ Partial Public Class FrmGarmetraAmalHaraka
     End Sub
 
     Private Sub TreeCostName_ButtonClick(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles TreeCostName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
             ' The mark is set before the delete runs, so the Click event that follows is consumed
             ' in TreeCostName_Click and does not reopen the lookup.
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeCostName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -113,15 +113,15 @@ Partial Public Class FrmGarmetraAmalHaraka
     Private Sub TreeCostName_Click(sender As Object, e As EventArgs) Handles TreeCostName.Click
         ' This swallows the click that belongs to the delete button, which was marked in
         ' TreeCostName_ButtonClick.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If TreeCostName.Properties.TextEditStyle <> 0 Then
             TreeCostName_ButtonClick(Nothing, Nothing)
         End If
     End Sub
 
     Private Sub TreeName_ButtonClick(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles TreeName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -159,7 +159,7 @@ Partial Public Class FrmGarmetraAmalHaraka
     Private Sub TreeName_Click(sender As Object, e As EventArgs) Handles TreeName.Click
         ' This swallows the click that belongs to the delete button, so clearing does not reopen
         ' the tree search.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If TreeName.Properties.TextEditStyle <> 0 Then
             TreeName_ButtonClick(Nothing, Nothing)
         End If
@@ -200,14 +200,14 @@ Partial Public Class FrmGarmetraAmalHaraka
     Private Sub GarmetraAmalState_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles GarmetraAmalState.SelectedIndexChanged
         Dim clr As Color
         If OBJ.ToDec(GarmetraAmalState.SelectedIndex) = 1 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalState, clr)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalState, clr)
         ElseIf OBJ.ToDec(GarmetraAmalState.SelectedIndex) = 2 Then
             ' Indices 2 to 4 each get a fixed colour, and index 0 leaves the background as it is.
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalState, Color.Orange)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalState, Color.Orange)
         ElseIf OBJ.ToDec(GarmetraAmalState.SelectedIndex) = 3 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalState, Color.MediumSeaGreen)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalState, Color.MediumSeaGreen)
         ElseIf OBJ.ToDec(GarmetraAmalState.SelectedIndex) = 4 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalState, Color.LightCoral)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalState, Color.LightCoral)
         End If
         If OBJ.ToDec(GarmetraAmalState.SelectedIndex) = 0 Or OBJ.ToDec(GarmetraAmalState.SelectedIndex) = 1 Then
             clr = GarmetraAmalState.BackColor

@@ -11,7 +11,7 @@ Partial Public Class FrmGarmetraAmalHaraka
         If OBJ.ToDec(TreeID.Text) <> 0 Then Condition &= " AND TreeID=" & OBJ.ToDec(TreeID.Text)
         If OBJ.ToDec(TreeCostID.Text) <> 0 Then Condition &= " AND TreeCostID=" & OBJ.ToDec(TreeCostID.Text)
         Condition &= SilaDimensionTags.ProjectCondition("a.ProjectID", ProjectID.Text)
-        Condition &= SilaBranchScope.ReportFilter("a.BranchID", BranchID.Text)
+        Condition &= VelratoBranchScope.ReportFilter("a.BranchID", BranchID.Text)
         ' Index 0 means no state filter; the stored state is the index minus one, so index 2
         ' filters state 1.
         If OBJ.ToDec(GarmetraAmalState.SelectedIndex) > 0 Then Condition &= " AND GarmetraAmalState=" & OBJ.ToDec(GarmetraAmalState.SelectedIndex - 1)
@@ -115,7 +115,7 @@ Partial Public Class FrmGarmetraAmalHaraka
         If SilaReportDimensions.BranchesVisible() Then
             dimColumns &= "(SELECT BranchName FROM TblBranch WHERE BranchID=a.BranchID) AS BranchName, "
         End If
-        Dim myDataTable As DataTable = Await SilaReadOnlyDataLoader.ExecuteDataTableAsync("SELECT *, " & calcColumns &
+        Dim myDataTable As DataTable = Await VelratoReadOnlyDataLoader.ExecuteDataTableAsync("SELECT *, " & calcColumns &
                     myStr & ", " & dimColumns &
                     "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID) AS TreeName, " &
                     "(SELECT TreeCostName FROM TblTreeCost WHERE TreeCostID=a.TreeCostID) AS TreeCostName, " &

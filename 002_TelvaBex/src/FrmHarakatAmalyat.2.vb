@@ -86,7 +86,7 @@ Partial Public Class FrmHarakatAmalyat
         ' The plan and the shell are built before BtnNew_Click runs below.
         ColumnPlan()
         EnsureReportShell()
-        VelratoReportDimensions.ApplyCostCenterLayoutFilter(TreeCostID, TreeCostName, ReportLayoutTreeCostName)
+        SilaReportDimensions.ApplyCostCenterLayoutFilter(TreeCostID, TreeCostName, ReportLayoutTreeCostName)
 
         ' Passes Nothing as sender and args, so the handler must not rely on either.
         BtnNew_Click(Nothing, Nothing)

@@ -100,7 +100,7 @@ Partial Public Class FrmHarakatAmalyat
                 TreeCostID.Text = OBJ.ToDec(UserDr("TreeCostID"))
             End If
         End If
-        VelratoReportDimensions.ResetCostCenterFilter(TreeCostID, TreeCostName)
+        SilaReportDimensions.ResetCostCenterFilter(TreeCostID, TreeCostName)
     End Sub
 
     Private Sub BtnPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnPrint.Click

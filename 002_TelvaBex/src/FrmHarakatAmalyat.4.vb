@@ -55,7 +55,7 @@ Partial Public Class FrmHarakatAmalyat
             BtnPrint_Click(Nothing, Nothing)
         ElseIf (e.KeyCode = Keys.F1) Then
             BtnNew_Click(Nothing, Nothing)
-        ElseIf e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        ElseIf e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Me.Close()
         End If

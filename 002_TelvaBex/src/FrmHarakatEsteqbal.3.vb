@@ -26,7 +26,7 @@ Partial Public Class FrmHarakatEsteqbal
             ' The first item means all methods, so the stored PayMethod is one less than the
             ' index. For example, index 1 filters PayMethod 0.
             If CmbPayMethod.SelectedIndex > 0 Then Append &= " AND a.PayMethod=" & CmbPayMethod.SelectedIndex - 1
-            Append &= SilaHospitalShiftGuard.BuildShiftFilter(CmbShift, "a")
+            Append &= VelratoHospitalShiftGuard.BuildShiftFilter(CmbShift, "a")
             ' If neither box is checked, both are checked again on screen, so the search never
             ' filters out both patient types.
             If (Not ch_private.Checked And Not ch_company.Checked) Then
@@ -108,7 +108,7 @@ Partial Public Class FrmHarakatEsteqbal
         If (GridView1.RowCount = 0 Or dataTable.Rows.Count = 0) Then Exit Sub
 
         Dim Rpt As New Rpt_harakat_esteqbal
-        SilaReportBranding.ApplyFooter(Rpt)
+        VelratoReportBranding.ApplyFooter(Rpt)
         Rpt.DataSource = dataTable
         Rpt.Parameters("FromDate").Value = FromDate.EditValue
         Rpt.Parameters("ToDate").Value = ToDate.EditValue
@@ -171,7 +171,7 @@ Partial Public Class FrmHarakatEsteqbal
         SilaGridPrint.PrepareRightToLeft(Link)
         ColumnPlan().PreparePrint(Link)
         Link.RightToLeftLayout = True
-        SilaReportFrame.Apply(Link, BuildGridPrintFrame())
+        VelratoReportFrame.Apply(Link, BuildGridPrintFrame())
 
         Printing.ExportOptions.PrintPreview.DefaultFileName = Me.Text.Trim()
         SilaGridPrint.ShowInReportViewer(Link, Me.Text)

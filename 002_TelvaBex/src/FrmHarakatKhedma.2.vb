@@ -64,7 +64,7 @@ Partial Public Class FrmHarakatKhedma
         ' The column plan must exist before the shell binds to the grid.
         ColumnPlan()
         EnsureReportShell()
-        VelratoReportDimensions.ApplyCostCenterLayoutFilter(TreeCostID, TreeCostName, ReportLayoutTreeCostName)
+        SilaReportDimensions.ApplyCostCenterLayoutFilter(TreeCostID, TreeCostName, ReportLayoutTreeCostName)
         ' The form opens with the default filters already applied and results loaded.
         BtnNew_Click(Nothing, Nothing)
     End Sub
@@ -247,7 +247,7 @@ Partial Public Class FrmHarakatKhedma
                 End If
             End If
         End If
-        VelratoReportDimensions.ResetCostCenterFilter(TreeCostID, TreeCostName)
+        SilaReportDimensions.ResetCostCenterFilter(TreeCostID, TreeCostName)
         OBJ.FillDxList(FatoraNote, "SELECT DISTINCT FatoraNote FROM TblKhedma WHERE FatoraNote <> '' AND FatoraNote IS NOT NULL", "FatoraNote")
         VelratoHospitalShiftGuard.FillShiftFilterCombo(CmbShift, "TblKhedma")
     End Sub

@@ -107,12 +107,12 @@ Partial Public Class FrmHarakatKhedma
         Dim compositeLink As New DevExpress.XtraPrinting.PrintableComponentLink(ps)
         ps.Links.Add(compositeLink)
         compositeLink.Component = GridControl1
-        VelratoGridPrint.PrepareRightToLeft(compositeLink)
+        SilaGridPrint.PrepareRightToLeft(compositeLink)
         ColumnPlan().PreparePrint(compositeLink)
         compositeLink.RightToLeftLayout = True
         VelratoReportFrame.Apply(compositeLink, BuildGridPrintFrame())
         ps.ExportOptions.PrintPreview.DefaultFileName = Me.Text.Trim()
-        VelratoGridPrint.ShowInReportViewer(compositeLink, Me.Text)
+        SilaGridPrint.ShowInReportViewer(compositeLink, Me.Text)
     End Sub
 
 End Class

@@ -23,8 +23,8 @@ Partial Public Class FrmHarakatKhedma
     Private Sub EiadaName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles EiadaName.ButtonClick
         ' The delete button is flagged before clearing. EiadaName_Click then consumes the flag
         ' instead of reopening the search.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             EiadaName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
         Else
             ' The department search runs only once a department type is chosen. Otherwise nothing
@@ -64,7 +64,7 @@ Partial Public Class FrmHarakatKhedma
     End Sub
 
     Private Sub EiadaName_Click(sender As Object, e As EventArgs) Handles EiadaName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
         If EiadaName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then EiadaName_ButtonClick(Nothing, Nothing)
     End Sub
 
@@ -79,8 +79,8 @@ Partial Public Class FrmHarakatKhedma
     End Sub
 
     Private Sub DocName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles DocName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             DocName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
         Else
             ' Doctors are listed only for the chosen department, through TblDocEiada.
@@ -117,7 +117,7 @@ Partial Public Class FrmHarakatKhedma
     End Sub
 
     Private Sub DocName_Click(sender As Object, e As EventArgs) Handles DocName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
         If DocName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then DocName_ButtonClick(Nothing, Nothing)
     End Sub
 
@@ -289,7 +289,7 @@ Partial Public Class FrmHarakatKhedma
         End If
         ' Esc closes only without modifiers and when SilaEscClose allows it. Marking it handled
         ' stops further processing of the key.
-        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Close()
         End If

@@ -513,7 +513,7 @@ Public Class FrmHospitalRoom
                 Request.AdditionalItemValues.Add("RoomCareType", CByte(Math.Max(0, RoomCareType.SelectedIndex)))
             End If
 
-            Dim Result = SilaItemCreationService.CreateItem(Request, OBJ.SQLconn.ConnectionString)
+            Dim Result = VelratoItemCreationService.CreateItem(Request, OBJ.SQLconn.ConnectionString)
 
             If Result.IsSuccess Then
                 ' Writing the new id back makes a second save update this room instead of creating
@@ -659,7 +659,7 @@ Public Class FrmHospitalRoom
 
         link1.RightToLeftLayout = True
 
-        SilaReportFrame.Apply(link1, BuildPrintFrame)
+        VelratoReportFrame.Apply(link1, BuildPrintFrame)
 
         ps.ExportOptions.PrintPreview.DefaultFileName = "تقرير الغرف"
 

@@ -57,7 +57,7 @@ Public Class FrmImageCard
             BtnSave_Click(Nothing, Nothing)
         ElseIf e.KeyCode = Keys.F12 Then
             BtnDelete_Click(Nothing, Nothing)
-        ElseIf e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        ElseIf e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             Me.Close()
         End If
     End Sub

@@ -89,7 +89,7 @@ Public Class FrmInfo
         Else
             _infoHasRow = True
             SaveStatus.ReportSaved(saveToken, "تم حفظ بيانات الشركة")
-            Call SilaReadOnlyDataLoader.ClearSessionCache()
+            Call VelratoReadOnlyDataLoader.ClearSessionCache()
             XtraMessageBox.Show("تم حفظ البيانات بنجـاح", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
         End If

@@ -42,9 +42,9 @@ Public Class FrmInvoiceExpenseEditor
             .RightToLeft = RightToLeft.Yes,
             .Padding = New Padding(8)
         }
-        Dim btnSave As New SilaManufacturingDialogCommand("SaveLines")
+        Dim btnSave As New VelratoManufacturingDialogCommand("SaveLines")
         ' Cancel has no Click handler here. Escape reaches it through CancelButton.
-        Dim btnCancel As New SilaManufacturingDialogCommand("Cancel")
+        Dim btnCancel As New VelratoManufacturingDialogCommand("Cancel")
         AddHandler btnSave.Click, Sub(sender, e)
                                       Try
                                           ' DialogResult is set only after CommitLines returns. If

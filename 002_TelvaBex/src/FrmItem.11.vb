@@ -46,7 +46,7 @@ Partial Public Class FrmItem
             Dim Cysarex As String = ""
             ' The barcode is looked up across all items, not just this one, so a barcode can
             ' belong to only one item.
-            Dim ExistingBarcodeTable As DataTable = SilaReadOnlyDataLoader.ExecuteDataTable("SELECT TOP(1) ItemID FROM dbo.TblBarcode WHERE ItemBarcode=@barcode",
+            Dim ExistingBarcodeTable As DataTable = VelratoReadOnlyDataLoader.ExecuteDataTable("SELECT TOP(1) ItemID FROM dbo.TblBarcode WHERE ItemBarcode=@barcode",
                                                                                             {New SqlClient.SqlParameter("@barcode", SqlDbType.NVarChar, -1) With {.Value = ItemBarcode.Text.Trim}}, 30)
             ' No row counts as 0, which the next test treats as "barcode not used anywhere".
             Dim ExistingBarcodeItemID As Object = If(ExistingBarcodeTable.Rows.Count = 0, 0D, OBJ.ToDec(ExistingBarcodeTable.Rows(0)("ItemID"), Nothing))
@@ -319,7 +319,7 @@ Partial Public Class FrmItem
     Private Sub ItemFilterGroupName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles ItemFilterGroupName.ButtonClick
         ' Clearing the group also clears the classification, since a classification is valid only
         ' within its group.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
             ItemFilterGroupName.Text = ""
             ItemFilterGroupID.Text = ""
             ItemFilterClassificationName.Text = ""
@@ -330,7 +330,7 @@ Partial Public Class FrmItem
     End Sub
 
     Private Sub ItemFilterClassificationName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles ItemFilterClassificationName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
             ItemFilterClassificationName.Text = ""
             ItemFilterClassificationID.Text = ""
         ElseIf ItemFilterGroupName.Text.Trim = "" Then
@@ -348,7 +348,7 @@ Partial Public Class FrmItem
         Dim Context As Tuple(Of Boolean, Long, String, Boolean) = CurrentItemFilterContext()
         If Context Is Nothing Then Exit Sub
         ' The menu is not shown at all when the user may not change the item's child data.
-        If Not IsItemChildMutationAllowed(SilaWorkspaceAuthorizationService.CurrentUserNumber(), UserDr, False) Then Exit Sub
+        If Not IsItemChildMutationAllowed(VelratoWorkspaceAuthorizationService.CurrentUserNumber(), UserDr, False) Then Exit Sub
 
         ' When Item4 is True the caption offers to stop, and when False it offers to activate.
         MenuToggleItemFilter.Caption = If(Context.Item4, "إيقاف", "تنشيط")

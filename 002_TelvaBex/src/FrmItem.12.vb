@@ -64,7 +64,7 @@ Partial Public Class FrmItem
     End Sub
 
     Private Sub ItemCategoryName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles ItemCategoryName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
             Me.ItemCategoryID.Text = ""
             Me.ItemCategoryName.Text = ""
             ScheduleItemMasterPlusGestureEnd(sender)
@@ -80,7 +80,7 @@ Partial Public Class FrmItem
         End If
 
         Dim childMutationAllowed = IsItemChildMutationAllowed(
-            SilaWorkspaceAuthorizationService.CurrentUserNumber(),
+            VelratoWorkspaceAuthorizationService.CurrentUserNumber(),
             TelvaBexModule.UserDr,
             False)
         Dim result = FrmItemCategoryTreeSelector.SelectCategory(
@@ -171,7 +171,7 @@ Partial Public Class FrmItem
         If e Is Nothing Then Exit Sub
         ' Plus and Delete start a gesture on MouseDown so the Click that follows the button press
         ' does not also open the selector. Only the category editor has the Delete gesture.
-        If SilaComboBoxEditDeleteSupport.IsEditorButtonAtPoint(sender, e.Location, DevExpress.XtraEditors.Controls.ButtonPredefines.Plus) OrElse (sender Is ItemCategoryName AndAlso SilaComboBoxEditDeleteSupport.IsEditorButtonAtPoint(sender, e.Location, DevExpress.XtraEditors.Controls.ButtonPredefines.Delete)) Then
+        If VelratoComboBoxEditDeleteSupport.IsEditorButtonAtPoint(sender, e.Location, DevExpress.XtraEditors.Controls.ButtonPredefines.Plus) OrElse (sender Is ItemCategoryName AndAlso VelratoComboBoxEditDeleteSupport.IsEditorButtonAtPoint(sender, e.Location, DevExpress.XtraEditors.Controls.ButtonPredefines.Delete)) Then
             _itemMasterPlusGesture.BeginGesture(sender)
         End If
     End Sub
@@ -281,10 +281,10 @@ Partial Public Class FrmItem
     End Sub
 
     Private Sub BarcodeUnitName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles BarcodeUnitName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
             ' Marks the click so BarcodeUnitName_Click consumes it instead of reopening the
             ' search, then reuses the Delete key path.
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             BarcodeUnitName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -325,7 +325,7 @@ Partial Public Class FrmItem
     End Sub
 
     Private Sub BarcodeUnitName_Click(sender As Object, e As EventArgs) Handles BarcodeUnitName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If CType(Me.BarcodeUnitName.Properties, RepositoryItemButtonEdit).TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             BarcodeUnitName_ButtonClick(Nothing, Nothing)
         End If

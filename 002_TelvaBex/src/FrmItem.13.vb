@@ -44,7 +44,7 @@ Partial Public Class FrmItem
     Private Sub BtnShorCut_Click(sender As Object, e As EventArgs) Handles BtnShorCut.Click
         ' The shortcut manager is used only when the switch is on, the service is ready and
         ' HomeAssistantConfigured is false. Otherwise FrmShortCut opens in "Set" mode.
-        If VelratoStartupPerformanceSwitches.ItemShortcutPanel AndAlso VelratoItemShortcutService.IsReady AndAlso Not VelratoItemShortcutService.HomeAssistantConfigured Then
+        If VelratoStartupPerformanceSwitches.ItemShortcutPanel AndAlso SilaItemShortcutService.IsReady AndAlso Not SilaItemShortcutService.HomeAssistantConfigured Then
             Dim focusItemID As Long = 0
             ' Items whose type is "إضافات" open with item ID 0 instead of the current item.
             If ItemType.Text <> "إضافات" Then
@@ -125,7 +125,7 @@ Partial Public Class FrmItem
 
             For i As Integer = 0 To DT.Rows.Count - 1
                 Dim ItemID As Long = OBJ.ToDec(DT.Rows(i)!ItemID, Nothing)
-                Dim refreshResult As VelratoItemCostRefreshResult = VelratoItemCostService.RefreshItem(connectionString, ItemID, updateSarJ1)
+                Dim refreshResult As SilaItemCostRefreshResult = SilaItemCostService.RefreshItem(connectionString, ItemID, updateSarJ1)
                 If Not refreshResult.Success Then
                     failureMessages.Add("الصنف " & CStr(ItemID) & ": " & refreshResult.ErrorMessage)
                     ' A failed item also skips the default unit price sync below.

@@ -226,7 +226,7 @@ Partial Public Class FrmItem
                 sqlc.ExecuteNonQuery()
                 ' The cached thumbnail is dropped after the new image is written, so lists do not
                 ' keep showing the old picture.
-                SilaItemImageThumbnailCache.Invalidate(OBJ.ToDec(ItemID.Text))
+                VelratoItemImageThumbnailCache.Invalidate(OBJ.ToDec(ItemID.Text))
                 SetUserHistory(0, 0, "إضافة صورة صنف", "إضافة صورة للصنف [ " & OBJ.ToDec(ItemID.Text) & " - " & ItemName.Text.Trim & " ]  عند الساعة: " & Now & " ")
                 XtraMessageBox.Show("تم حفظ الصورة للصنف [ " & OBJ.ToDec(ItemID.Text) & " - " & ItemName.Text.Trim & " ] بنجاح ", "الـحـفـظ", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Catch ex As Exception
@@ -258,7 +258,7 @@ Partial Public Class FrmItem
                 ItemImage.Image = Nothing
                 ' The editor and the thumbnail cache are cleared only when the database update
                 ' reports no error.
-                SilaItemImageThumbnailCache.Invalidate(OBJ.ToDec(ItemID.Text))
+                VelratoItemImageThumbnailCache.Invalidate(OBJ.ToDec(ItemID.Text))
             End If
             SetUserHistory(0, 0, "حذف صورة صنف", "حذف صورة الصنف [ " & OBJ.ToDec(ItemID.Text) & " - " & ItemName.Text.Trim & " ]  عند الساعة: " & Now & " ")
         Catch ex As Exception

@@ -90,8 +90,8 @@ Partial Public Class FrmItem
     Private Sub CarColor_ButtonClick(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles CarColor.ButtonClick, CarCountry.ButtonClick, CarMoreInfo.ButtonClick, CarYearMade.ButtonClick, ItemGearBox.ButtonClick, CarStoreName.ButtonClick, CarSaleName.ButtonClick, CarHajezName.ButtonClick
         ' The delete button clears the text through the key handler. It also marks the combo so
         ' that the Click event that follows is ignored.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             CarColor_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -116,7 +116,7 @@ Partial Public Class FrmItem
     End Sub
 
     Private Sub CarColor_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CarColor.Click, CarCountry.Click, CarMoreInfo.Click, CarYearMade.Click, ItemGearBox.Click, CarStoreName.Click, CarSaleName.Click, CarHajezName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Exit Sub
         End If
         Dim Cmb As DevExpress.XtraEditors.ComboBoxEdit = TryCast(sender, DevExpress.XtraEditors.ComboBoxEdit)
@@ -161,7 +161,7 @@ Partial Public Class FrmItem
         Else
             If OBJ.ToDec(GridView1.GetRowCellDisplayText(e.RowHandle, colCarSale), Nothing) = 1 Then e.Appearance.BackColor2 = Color.FromArgb(150, Color.MediumSeaGreen) : Exit Sub Else e.Appearance.BackColor2 = e.Appearance.BackColor
             If OBJ.ToDec(GridView1.GetRowCellDisplayText(e.RowHandle, colCarHajez), Nothing) = 1 Then e.Appearance.BackColor2 = Color.FromArgb(150, Color.Orange) : Exit Sub Else e.Appearance.BackColor2 = e.Appearance.BackColor
-            If OBJ.ToDec(GridView1.GetRowCellDisplayText(e.RowHandle, colCarStore), Nothing) = 1 Then e.Appearance.BackColor = Color.FromArgb(150, Color.LightBlue) : SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance) Else e.Appearance.BackColor2 = e.Appearance.BackColor
+            If OBJ.ToDec(GridView1.GetRowCellDisplayText(e.RowHandle, colCarStore), Nothing) = 1 Then e.Appearance.BackColor = Color.FromArgb(150, Color.LightBlue) : VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance) Else e.Appearance.BackColor2 = e.Appearance.BackColor
         End If
     End Sub
     ''' <summary>
@@ -272,7 +272,7 @@ Partial Public Class FrmItem
         printableComponentLink1.Component = Me.GridControl6
         SilaGridPrint.PrepareRightToLeft(printableComponentLink1)
         printableComponentLink1.RightToLeftLayout = True
-        SilaReportFrame.Apply(printableComponentLink1, BuildSerialPrintFrame())
+        VelratoReportFrame.Apply(printableComponentLink1, BuildSerialPrintFrame())
         ps.ExportOptions.PrintPreview.DefaultFileName = "تقرير بالأرقام التسلسلية للصنف"
         FrmReport.docViewer.DocumentSource = printableComponentLink1
         FrmReport.docViewer.Refresh()

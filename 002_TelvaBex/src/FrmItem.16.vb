@@ -93,7 +93,7 @@ Partial Public Class FrmItem
             ' The dimension line is used only when ShowAlbaad is on, the dimension group is
             ' visible and the length is above zero. Otherwise the label shows the selling price.
             If ProgDr("ShowAlbaad") = 1 AndAlso GroupControlCysarex.Visible AndAlso OBJ.ToDec(Altol.Text) > 0 Then
-                f.TempText2 = OBJ.ToDec(Altol.Text, "0.00") & " × " & OBJ.ToDec(Alard.Text, "0.00") & " = " & OBJ.ToDec(SilaSlabAreaLogic.Area(OBJ.ToDec(Altol.Text), OBJ.ToDec(Alard.Text)), "0.00")
+                f.TempText2 = OBJ.ToDec(Altol.Text, "0.00") & " × " & OBJ.ToDec(Alard.Text, "0.00") & " = " & OBJ.ToDec(VelratoSlabAreaLogic.Area(OBJ.ToDec(Altol.Text), OBJ.ToDec(Alard.Text)), "0.00")
             Else
                 f.TempText2 = "سعر البيع: " & ItemSar.Text
             End If
@@ -109,8 +109,8 @@ Partial Public Class FrmItem
     Private Sub TreeName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles ItemTreeName.ButtonClick
         ' The delete button clears the fields through the Delete key path. It is marked so the
         ' Click that follows does not open the tree.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
@@ -143,7 +143,7 @@ Partial Public Class FrmItem
         End If
     End Sub
     Private Sub TreeName_Click(sender As Object, e As EventArgs) Handles ItemTreeName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
         If ItemTreeName.Properties.TextEditStyle = TextEditStyles.Standard Then Return
         TreeName_ButtonClick(Nothing, Nothing)
     End Sub

@@ -166,7 +166,7 @@ Partial Public Class FrmItem
             stok = NormalizeArabicText(stok)
             ' Spaces become %, so the words of the search may have other text between them but
             ' must stay in the same order.
-            stok = SilaSqlText.EscapeLikeText(ItemName.Text).Replace(" ", "%")
+            stok = VelratoSqlText.EscapeLikeText(ItemName.Text).Replace(" ", "%")
             ' The term is matched against the ID as text, codes, barcode, the category path, the
             ' code or name of any ancestor category through the closure view, group and
             ' classification names, legacy names, and the descriptive fields.
@@ -221,7 +221,7 @@ Partial Public Class FrmItem
                 If DateTime.UtcNow - cachedReady < TimeSpan.FromSeconds(30) Then Return False
             End If
             ' This returns 1 only when both CutUnit and CutEdges exist.
-            Dim dt As DataTable = SilaReadOnlyDataLoader.ExecuteDataTableWithConnection("SELECT CASE WHEN COL_LENGTH(N'dbo.TblItemNisba',N'CutUnit') IS NULL OR COL_LENGTH(N'dbo.TblItemNisba',N'CutEdges') IS NULL THEN 0 ELSE 1 END AS Ready", 15, connString, Nothing)
+            Dim dt As DataTable = VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection("SELECT CASE WHEN COL_LENGTH(N'dbo.TblItemNisba',N'CutUnit') IS NULL OR COL_LENGTH(N'dbo.TblItemNisba',N'CutEdges') IS NULL THEN 0 ELSE 1 END AS Ready", 15, connString, Nothing)
             Dim ready As Boolean = dt.Rows.Count = 1 AndAlso OBJ.ToDec(dt.Rows(0)("Ready")) = 1
             ItemNisbaCutProbeCache(connString) = If(ready, DateTime.MaxValue, DateTime.UtcNow)
             Return ready
@@ -240,7 +240,7 @@ Partial Public Class FrmItem
             End If
             ' Same caching as the cut-column probe. A database without the column is checked again
             ' at most every 30 seconds.
-            Dim dt As DataTable = SilaReadOnlyDataLoader.ExecuteDataTableWithConnection("SELECT CASE WHEN COL_LENGTH(N'dbo.TblItem',N'MarbleWastePercent') IS NULL THEN 0 ELSE 1 END AS Ready", 15, connString, Nothing)
+            Dim dt As DataTable = VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection("SELECT CASE WHEN COL_LENGTH(N'dbo.TblItem',N'MarbleWastePercent') IS NULL THEN 0 ELSE 1 END AS Ready", 15, connString, Nothing)
             Dim ready As Boolean = dt.Rows.Count = 1 AndAlso OBJ.ToDec(dt.Rows(0)("Ready")) = 1
             MarbleWastePercentProbeCache(connString) = If(ready, DateTime.MaxValue, DateTime.UtcNow)
             Return ready

@@ -195,7 +195,7 @@ Partial Public Class FrmItem
         ' This uses the same rule as ShowingEditor, so greyed cells are exactly the ones that
         ' refuse editing. Negative handles are not data rows.
         If (e.Column Is colItemNisbaCutUnit OrElse e.Column Is colItemNisbaCutEdges) AndAlso e.RowHandle >= 0 AndAlso Not ItemNisbaCutCellEditable(e.RowHandle, e.Column) Then
-            e.Appearance.ForeColor = SilaWorkspaceThemeHelper.DisabledTextColor
+            e.Appearance.ForeColor = VelratoWorkspaceThemeHelper.DisabledTextColor
             e.Appearance.Options.UseForeColor = True
         End If
     End Sub
@@ -242,7 +242,7 @@ Partial Public Class FrmItem
         Dim currentItemSource As String = If(OBJ.SQLconn Is Nothing, "", OBJ.SQLconn.ConnectionString)
         ' The guard is built before the dialog and evaluated again after it and after the query.
         ' The selection is applied only while it still holds.
-        Dim canCaptureSelection = SilaItemPickerEditorSupport.CaptureSelectionGuard(ItemNameGift, Function() currentItemSource = Me.ItemMasterConnectionString, ItemID, ItemIDGift, IDNumberGift)
+        Dim canCaptureSelection = VelratoItemPickerEditorSupport.CaptureSelectionGuard(ItemNameGift, Function() currentItemSource = Me.ItemMasterConnectionString, ItemID, ItemIDGift, IDNumberGift)
 
 
         ' Reset so that a stale ID from a previous use of the dialog is not read as a pick.

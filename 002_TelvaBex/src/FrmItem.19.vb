@@ -108,7 +108,7 @@ Partial Public Class FrmItem
         ' while one runs.
         BtnSave_Dameg.Enabled = False
         Try
-            VelratoItemMergeService.Merge(ItemMasterConnectionString, SourceID, TargetID, OBJ.ToDec(User), Nothing)
+            SilaItemMergeService.Merge(ItemMasterConnectionString, SourceID, TargetID, OBJ.ToDec(User), Nothing)
             XtraMessageBox.Show("تم دمج الصنفين وحفظ الباركودات والوحدات بنجاح.", "الدمج", MessageBoxButtons.OK, MessageBoxIcon.Information)
             BtnNew_Dameg_Click(Nothing, Nothing)
             ' The grid is reloaded with no condition, which also drops the below-cost filter.
@@ -200,7 +200,7 @@ Partial Public Class FrmItem
         Try
             canShowCatalog = OBJ IsNot Nothing AndAlso
                 OBJ.SQLconn IsNot Nothing AndAlso
-                VelratoMarbleRuntime.IsEnabled(OBJ.SQLconn.ConnectionString) AndAlso
+                SilaMarbleRuntime.IsEnabled(OBJ.SQLconn.ConnectionString) AndAlso
                 VelratoPermissionEvaluator.CanExecuteLegacyField("BarItem", False)
         Catch
             canShowCatalog = False
@@ -212,9 +212,9 @@ Partial Public Class FrmItem
         Dim currentItemID = OBJ.ToDec(ItemID.Text)
         ' Only a saved item whose type index is 1 is passed. Otherwise the catalog opens with 0.
         If currentItemID > 0 AndAlso ItemType.SelectedIndex = 1 Then
-            VelratoMarbleTools.ShowCatalog(Me, CLng(currentItemID))
+            SilaMarbleTools.ShowCatalog(Me, CLng(currentItemID))
         Else
-            VelratoMarbleTools.ShowCatalog(Me, 0L)
+            SilaMarbleTools.ShowCatalog(Me, 0L)
         End If
     End Sub
     Private Sub OpenSlabEditor(sender As Object, e As EventArgs) Handles BtnSlabEditor.Click
@@ -246,9 +246,9 @@ Partial Public Class FrmItem
         XtraTabPageStoreOnline.PageVisible = VelratoStoreAvailability.IsAvailable
         ' The store control is built only once, on the first Shown while the store is available.
         If VelratoStoreAvailability.IsAvailable AndAlso storeItem Is Nothing Then
-            VelratoStoreDesktop.TryAction(
+            SilaStoreDesktop.TryAction(
                 Sub()
-                    storeItem = New VelratoStoreItemControl(VelratoStoreDesktop.Repository())
+                    storeItem = New SilaStoreItemControl(SilaStoreDesktop.Repository())
                     XtraTabPageStoreOnline.Controls.Add(storeItem)
                     AddHandler storeItem.ImagesChanged, AddressOf ReloadItemImage
                     RefreshStoreItem()
@@ -263,7 +263,7 @@ Partial Public Class FrmItem
 
     Private Sub RefreshStoreItem()
         If VelratoStoreAvailability.IsAvailable AndAlso storeItem IsNot Nothing Then
-            VelratoStoreDesktop.TryAction(
+            SilaStoreDesktop.TryAction(
                 Sub() storeItem.LoadItem(OBJ.ToDec(ItemID.Text)))
         End If
     End Sub
@@ -280,7 +280,7 @@ Partial Public Class FrmItem
     Private Sub ReloadItemImage()
         ' The column is converted to varbinary(max) so the cell comes back as a byte array.
         ' Parameters are passed as name, value pairs.
-        Dim imageTable As DataTable = VelratoStoreDesktop.Repository().Read("SELECT CONVERT(varbinary(max),ItemImage) Bytes FROM dbo.TblItem WHERE ItemID=@id", New Object() {"@id", CLng(OBJ.ToDec(ItemID.Text))})
+        Dim imageTable As DataTable = SilaStoreDesktop.Repository().Read("SELECT CONVERT(varbinary(max),ItemImage) Bytes FROM dbo.TblItem WHERE ItemID=@id", New Object() {"@id", CLng(OBJ.ToDec(ItemID.Text))})
         ' The old image is disposed only after the editor holds its replacement, so the editor
         ' never shows a disposed image.
         Dim oldImage As Image = ItemImage.Image

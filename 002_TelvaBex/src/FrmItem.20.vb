@@ -25,7 +25,7 @@ Partial Public Class FrmItem
             ' wait compare against them, so a user or database switch during the wait cancels the
             ' run.
             Dim connectionString As String = If(TelvaBexModule.OBJ.SQLconn Is Nothing, "", TelvaBexModule.OBJ.SQLconn.ConnectionString)
-            Dim userNumber As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+            Dim userNumber As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
             Dim costAsSarShra As Boolean = TelvaBexModule.ProgDr IsNot Nothing AndAlso TelvaBexModule.OBJ.ToDec(TelvaBexModule.ProgDr("CostAsSarShra"), Nothing) <> 0
 
             ' Wait-form errors are swallowed so a splash problem cannot abort the repair.
@@ -45,7 +45,7 @@ Partial Public Class FrmItem
 
             ' Permission, user and connection are checked again because they may have changed
             ' while the preview ran.
-            If Not CanRunItemCostRepair() OrElse userNumber <> SilaWorkspaceAuthorizationService.CurrentUserNumber() OrElse TelvaBexModule.OBJ.SQLconn Is Nothing OrElse Not String.Equals(connectionString, TelvaBexModule.OBJ.SQLconn.ConnectionString, StringComparison.Ordinal) Then
+            If Not CanRunItemCostRepair() OrElse userNumber <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() OrElse TelvaBexModule.OBJ.SQLconn Is Nothing OrElse Not String.Equals(connectionString, TelvaBexModule.OBJ.SQLconn.ConnectionString, StringComparison.Ordinal) Then
                 Return False
             End If
 
@@ -65,7 +65,7 @@ Partial Public Class FrmItem
 
             ' The same checks run again because the preview dialog is modal and the session may
             ' change while it is open.
-            If Not CanRunItemCostRepair() OrElse userNumber <> SilaWorkspaceAuthorizationService.CurrentUserNumber() OrElse TelvaBexModule.OBJ.SQLconn Is Nothing OrElse Not String.Equals(connectionString, TelvaBexModule.OBJ.SQLconn.ConnectionString, StringComparison.Ordinal) Then
+            If Not CanRunItemCostRepair() OrElse userNumber <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() OrElse TelvaBexModule.OBJ.SQLconn Is Nothing OrElse Not String.Equals(connectionString, TelvaBexModule.OBJ.SQLconn.ConnectionString, StringComparison.Ordinal) Then
                 Return False
             End If
 
@@ -131,7 +131,7 @@ Partial Public Class FrmItem
             ' With the image column hidden, ItemImage is selected as NULL. This avoids loading
             ' image bytes while keeping the same column set.
             If colItemImage.Visible = False Then
-                Dim schemaTable = Await SilaReadOnlyDataLoader.GetCachedDataTableAsync("Static.TblItem.Schema", "SELECT TOP(0) * FROM TblItem", 30, CancellationToken.None)
+                Dim schemaTable = Await VelratoReadOnlyDataLoader.GetCachedDataTableAsync("Static.TblItem.Schema", "SELECT TOP(0) * FROM TblItem", 30, CancellationToken.None)
                 If schemaTable IsNot Nothing AndAlso schemaTable.Columns.Contains("ItemImage") Then
                     Dim selectedColumns As New List(Of String)
                     For Each column As DataColumn In schemaTable.Columns
@@ -174,7 +174,7 @@ Partial Public Class FrmItem
                 & SilaItemMasterQueryHelper.StandardItemFilter(TelvaBexModule.OBJ.SQLconn.ConnectionString, "a") _
                 & Query
 
-            Dim executeQuery = Await SilaReadOnlyDataLoader.ExecuteDataTableAsync(sql, 30, CancellationToken.None)
+            Dim executeQuery = Await VelratoReadOnlyDataLoader.ExecuteDataTableAsync(sql, 30, CancellationToken.None)
 
             If executeQuery.Columns.Contains("ItemFilterGroupScopeKey") Then
                 executeQuery.Columns.Remove("ItemFilterGroupScopeKey")
@@ -205,7 +205,7 @@ Partial Public Class FrmItem
 
             ' Only non-default units are listed, so rows come in UnitID order. UnitMelsavel is
             ' ItemMelsavel / UnitKmia; for example, 120 / 12 gives "10.000".
-            Dim executeQuery = Await SilaReadOnlyDataLoader.ExecuteDataTableAsync("SELECT *, (SELECT FORMAT(ItemMelsavel/a.UnitKmia,'0.000') FROM TblItem WHERE ItemID=a.ItemID AND UnitID=a.UnitID) AS UnitMelsavel " _
+            Dim executeQuery = Await VelratoReadOnlyDataLoader.ExecuteDataTableAsync("SELECT *, (SELECT FORMAT(ItemMelsavel/a.UnitKmia,'0.000') FROM TblItem WHERE ItemID=a.ItemID AND UnitID=a.UnitID) AS UnitMelsavel " _
                                               & " FROM TblUnity a WHERE ItemID=" & PID & " AND (UnitDefult IS NULL OR UnitDefult=0) " & Query _
                                               & " ORDER BY CASE WHEN a.UnitDefult=1 THEN 0 ELSE 1 END, a.UnitID ASC", 30, CancellationToken.None)
 

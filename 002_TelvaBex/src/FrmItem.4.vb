@@ -6,7 +6,7 @@ Partial Public Class FrmItem
     Friend Shared Function CanRunItemCostRepair() As Boolean
         ' Cost repair needs both the cost-view right and the edit (not delete) right for child
         ' rows.
-        Return SilaInventoryReportQueryPolicy.CanViewCosts() AndAlso IsItemChildMutationAllowed(SilaWorkspaceAuthorizationService.CurrentUserNumber(), UserDr, False)
+        Return SilaInventoryReportQueryPolicy.CanViewCosts() AndAlso IsItemChildMutationAllowed(VelratoWorkspaceAuthorizationService.CurrentUserNumber(), UserDr, False)
     End Function
 
     Private Sub ProtectItemColumns(sender As Object, e As EventArgs) Handles GridControl1.DataSourceChanged, GridView1.ColumnPositionChanged, Me.Shown
@@ -64,7 +64,7 @@ Partial Public Class FrmItem
             New SqlParameter("@name", SqlDbType.NVarChar, -1) With {.Value = UnitName.Text.Trim()},
             New SqlParameter("@excluded", SqlDbType.BigInt) With {.Value = excludedUnitID}
         }
-        Return SilaReadOnlyDataLoader.ExecuteDataTable(query, parameters, 30).Rows.Count > 0
+        Return VelratoReadOnlyDataLoader.ExecuteDataTable(query, parameters, 30).Rows.Count > 0
     End Function
 
     Friend Shared Function IsItemChildMutationAllowed(userNumber As Long,
@@ -95,7 +95,7 @@ Partial Public Class FrmItem
            SilaBranchMode.RefuseSeededCard(Me, SilaBranchCard.Item, CLng(OBJ.ToDec(ItemID.Text, Nothing))) Then
             Return False
         End If
-        If IsItemChildMutationAllowed(SilaWorkspaceAuthorizationService.CurrentUserNumber(),
+        If IsItemChildMutationAllowed(VelratoWorkspaceAuthorizationService.CurrentUserNumber(),
                                       UserDr, deleting) Then
             Return True
         End If
@@ -105,7 +105,7 @@ Partial Public Class FrmItem
     End Function
 
     Private Sub EnsureItemPickerEditors()
-        SilaItemPickerEditorSupport.Attach(
+        VelratoItemPickerEditorSupport.Attach(
             ItemNameGift,
             Sub()
                 ' Each picker action does nothing while its search button is disabled, so a locked
@@ -114,7 +114,7 @@ Partial Public Class FrmItem
             End Sub,
             AddressOf ClearGiftItemPicker)
 
-        SilaItemPickerEditorSupport.Attach(
+        VelratoItemPickerEditorSupport.Attach(
             ItemName_Damag,
             Sub()
                 If BtnSearchItem_Dameg.Enabled Then SelectMergeItem(ItemID_Dameg, ItemName_Damag)
@@ -126,7 +126,7 @@ Partial Public Class FrmItem
                 End If
             End Sub)
 
-        SilaItemPickerEditorSupport.Attach(
+        VelratoItemPickerEditorSupport.Attach(
             ItemName_Ori,
             Sub()
                 If BtnSearchItem_Ori.Enabled Then SelectMergeItem(ItemID_Ori, ItemName_Ori)
@@ -186,8 +186,8 @@ Partial Public Class FrmItem
         If connectionString = "" Then
             Throw New InvalidOperationException("اتصال قاعدة البيانات غير متاح.")
         End If
-        _itemMasterCategories = SilaItemMasterDataService.LoadCategories(connectionString, True)
-        _itemMasterSeries = SilaItemMasterDataService.LoadCodeSeries(connectionString, True)
+        _itemMasterCategories = VelratoItemMasterDataService.LoadCategories(connectionString, True)
+        _itemMasterSeries = VelratoItemMasterDataService.LoadCodeSeries(connectionString, True)
         _itemFilterGroups = SilaItemFilterDimensionService.LoadGroups(connectionString, True)
         ' The previous flag is restored rather than cleared, so a caller that already set it keeps
         ' it set.
@@ -400,7 +400,7 @@ Partial Public Class FrmItem
     End Sub
 
     Private Sub ApplyItemMasterHostOptions()
-        Dim userNumber As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim userNumber As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         UcItemMasterManagement1.CanEditStores = IsItemChildMutationAllowed(userNumber, UserDr, False)
         UcItemMasterManagement1.CanDeleteStores = IsItemChildMutationAllowed(userNumber, UserDr, True)
         ' Each program flag counts as on only when it equals 1.

@@ -242,7 +242,7 @@ Partial Public Class FrmItem
                 Dim Barcode As String = Convert.ToString(TxtItemBarcode.Tag).Trim()
                 Dim savingStatus = RecordStatus.BeginOperation()
 
-                Dim createResult = SilaItemCreationService.CreateItem(BuildNewItemCreationRequest(If(Barcode <> "CLEAR", Barcode, "")),
+                Dim createResult = VelratoItemCreationService.CreateItem(BuildNewItemCreationRequest(If(Barcode <> "CLEAR", Barcode, "")),
                                                                      ItemMasterConnectionString)
 
                 ' A blank user message falls back to a default, and the diagnostic is appended on
@@ -320,7 +320,7 @@ Partial Public Class FrmItem
                 End If
 
                 Dim savingStatus = RecordStatus.BeginOperation()
-                Dim updateResult = SilaItemCreationService.UpdateItem(New SilaItemUpdateRequest() With {
+                Dim updateResult = VelratoItemCreationService.UpdateItem(New VelratoItemUpdateRequest() With {
                     .ItemID = ItmID,
                     .ItemFilterGroupID = NullableMasterID(ItemFilterGroupID),
                     .ItemFilterGroupName = ItemFilterGroupName.Text.Trim(),
@@ -347,7 +347,7 @@ Partial Public Class FrmItem
                 RememberOriginalItemMasterSelection()
 
                 ' Cached thumbnails are dropped only after a successful update.
-                SilaItemImageThumbnailCache.Invalidate(ItmID)
+                VelratoItemImageThumbnailCache.Invalidate(ItmID)
                 RecordStatus.ReportSaved(savingStatus, "تم تعديل بيانات الصنف الأساسية")
                 SetUserHistory(0, 0, "تعديل صنف", "تعديل بيانات الصنف [ " & OBJ.ToDec(ItemID.Text, Nothing) & " - " & ItemName.Text.Trim & " ]  عند الساعة: " & Now & " ")
             End If

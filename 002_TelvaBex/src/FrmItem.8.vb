@@ -218,7 +218,7 @@ Partial Public Class FrmItem
         Link1.Component = GridControl1
         SilaGridPrint.PrepareRightToLeft(Link1)
         Link1.RightToLeftLayout = True
-        SilaReportFrame.Apply(Link1, BuildPrintFrame())
+        VelratoReportFrame.Apply(Link1, BuildPrintFrame())
 
         'show preview form
         PS.ExportOptions.PrintPreview.DefaultFileName = "الأصناف"

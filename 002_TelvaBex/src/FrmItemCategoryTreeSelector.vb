@@ -54,7 +54,7 @@ Partial Public Class FrmItemCategoryTreeSelector
         Try
 
             ' The raw argument is passed here, not the normalized field.
-            Dim categories = SilaItemMasterDataService.LoadCategories(connectionString, True)
+            Dim categories = VelratoItemMasterDataService.LoadCategories(connectionString, True)
             _selectableCategories = SilaItemCategorySelectorLogic.BuildSelectableCategories(categories, includeInactive, currentCategoryID)
             ' Clearing first makes the tree drop its old nodes before it binds the new list.
             TreeListCategories.DataSource = Nothing
@@ -246,7 +246,7 @@ Partial Public Class FrmItemCategoryTreeSelector
         Dim saveResult As VelratoItemMasterSaveResult
         Try
 
-            saveResult = SilaItemMasterDataService.SaveCategory(newCategory, _connectionString, _saveUser)
+            saveResult = VelratoItemMasterDataService.SaveCategory(newCategory, _connectionString, _saveUser)
 
         Catch ex As Exception
 
@@ -276,7 +276,7 @@ Partial Public Class FrmItemCategoryTreeSelector
             ' Guards the reload and the cleared search from the filter handlers, which would
             ' otherwise refocus the tree. The Finally block turns it off again.
             _isPreparing = True
-            Dim categories = SilaItemMasterDataService.LoadCategories(_connectionString, True)
+            Dim categories = VelratoItemMasterDataService.LoadCategories(_connectionString, True)
             _selectableCategories = SilaItemCategorySelectorLogic.BuildSelectableCategories(categories, _includeInactive, _currentCategoryID)
             TreeListCategories.DataSource = Nothing
             TreeListCategories.DataSource = _selectableCategories

@@ -149,7 +149,7 @@ Public Class FrmItemCodeSeriesCard
 
         If result.IsValid Then
             VelratoWorkspaceThemeHelper.ApplySemanticForeground(LblSeriesPreview, Color.FromArgb(3, 125, 68))
-            LblSeriesPreview.Text = "كود الصنف التالي: " & VelratoItemMasterCore.FormatSeriesCode(
+            LblSeriesPreview.Text = "كود الصنف التالي: " & SilaItemMasterCore.FormatSeriesCode(
                 TxtSeriesPrefix.Text.Trim(), nextNumber, digitCount, TxtSeriesSuffix.Text.Trim())
         Else
             VelratoWorkspaceThemeHelper.ApplySemanticForeground(LblSeriesPreview, Color.Firebrick)

@@ -45,7 +45,7 @@ Public Class FrmItemCostRepairPreview
     End Sub
 
     Private Sub FrmItemCostRepairPreview_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
-        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             DialogResult = DialogResult.Cancel
             Close()

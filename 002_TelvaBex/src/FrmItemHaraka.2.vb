@@ -98,7 +98,7 @@ Partial Public Class FrmItemHaraka
 
         ' The chosen item must still fall inside the category, group and classification filters.
         ' Otherwise the selection is dropped and the check fails.
-        If VelratoItemMasterQueryHelper.MatchesItem(OBJ.SQLconn.ConnectionString, currentItemID, CurrentItemFilter()) Then
+        If SilaItemMasterQueryHelper.MatchesItem(OBJ.SQLconn.ConnectionString, currentItemID, CurrentItemFilter()) Then
             Return True
         End If
 
@@ -146,10 +146,10 @@ Partial Public Class FrmItemHaraka
         ' the table throws.
         GridView1.BeginDataUpdate()
         Try
-            VelratoInventoryReportQueryPolicy.ProtectReportData(table)
+            SilaInventoryReportQueryPolicy.ProtectReportData(table)
             GridControl1.DataSource = table
 
-            VelratoInventoryReportQueryPolicy.ProtectAmountColumns(GridView1)
+            SilaInventoryReportQueryPolicy.ProtectAmountColumns(GridView1)
             Dim RowCount As Integer = If(table Is Nothing, 0, table.Rows.Count)
             ' Auto row height is kept only for results within the limit. A Nothing table counts as
             ' zero rows and keeps auto height.
@@ -269,9 +269,9 @@ Partial Public Class FrmItemHaraka
 
         _itemFilterController = New SilaItemFilterDimensionFilterController(ReportItemGroup, ReportItemClassification, OBJ.SQLconn.ConnectionString, True)
         _itemFilterController.Refresh()
-        Global.PrivaFen.VelratoDimensionUi.ApplyProjectLayoutFilter(ProjectID, ProjectName, ReportLayoutProjectName)
-        Global.PrivaFen.VelratoDimensionUi.ApplyBranchLayoutFilter(BranchID, BranchName, ReportLayoutBranchName)
-        Global.PrivaFen.VelratoReportDimensions.ApplyCostCenterLayoutFilter(TreeCostID, TreeCostName, ReportLayoutTreeCostName)
+        Global.PrivaFen.SilaDimensionUi.ApplyProjectLayoutFilter(ProjectID, ProjectName, ReportLayoutProjectName)
+        Global.PrivaFen.SilaDimensionUi.ApplyBranchLayoutFilter(BranchID, BranchName, ReportLayoutBranchName)
+        Global.PrivaFen.SilaReportDimensions.ApplyCostCenterLayoutFilter(TreeCostID, TreeCostName, ReportLayoutTreeCostName)
         ' This must run after StoreName.Enabled is set above, because BtnNew_Click keeps the
         ' current store only when the store editor is locked.
         BtnNew_Click(Nothing, Nothing)
@@ -314,7 +314,7 @@ Partial Public Class FrmItemHaraka
         _selectedItemCategoryID = Nothing
         If _itemFilterController IsNot Nothing Then _itemFilterController.Clear()
         OBJ.ClearControls(Me, "CLEAR")
-        Global.PrivaFen.VelratoDimensionUi.ResetReportBranch(BranchID, BranchName)
+        Global.PrivaFen.SilaDimensionUi.ResetReportBranch(BranchID, BranchName)
 
         If StoreEnabled = False Then : StoreID.Text = CurrentStoreID : StoreName.Text = CurrentStoreName : End If
         If Not IsNothing(UserDr) Then
@@ -325,11 +325,11 @@ Partial Public Class FrmItemHaraka
 
         'سماح او منع تعديل مركز التكلفة
         If FormAccess("مراكز التكلفة", False) = False OrElse (Not IsNothing(UserDr) AndAlso UserDr("ChangeTreeCost") = 0) Then : TreeCostName.Enabled = False : Else : TreeCostName.Enabled = True : End If
-        PrivaFen.VelratoReportDimensions.ResetCostCenterFilter(TreeCostID, TreeCostName)
+        PrivaFen.SilaReportDimensions.ResetCostCenterFilter(TreeCostID, TreeCostName)
 
         GridControl1.DataSource = Nothing
         ' The range defaults to the fiscal year start through today.
-        FromDate.EditValue = VelratoInventoryReportDateDefaults.FiscalYearStart(ProgDr, Today)
+        FromDate.EditValue = SilaInventoryReportDateDefaults.FiscalYearStart(ProgDr, Today)
         ToDate.EditValue = Today
         ' The footer presenter is created lazily, and Load calls this before Shown, so it must
         ' exist before Clear is called.
@@ -365,7 +365,7 @@ Partial Public Class FrmItemHaraka
         Dim Link As New PrintableComponentLink(PrintingSystem)
         PrintingSystem.Links.Add(Link)
         Link.Component = GridControl1
-        Global.PrivaFen.VelratoGridPrint.PrepareRightToLeft(Link)
+        Global.PrivaFen.SilaGridPrint.PrepareRightToLeft(Link)
         ColumnPlan().PreparePrint(Link)
         Link.RightToLeftLayout = True
         VelratoReportFrame.Apply(Link, BuildPrintFrame(company))
@@ -397,7 +397,7 @@ Partial Public Class FrmItemHaraka
         EnsureReportPresentation()
         If GridView1.DataRowCount > 0 Then
             _reportFooterPresenter.SetModel(VelratoInventoryReportFooterModel.FromItemMovementRows(
-                VelratoInventoryReportQueryPolicy.EnumerateFilteredRows(GridView1)))
+                SilaInventoryReportQueryPolicy.EnumerateFilteredRows(GridView1)))
         Else
             _reportFooterPresenter.Clear()
         End If

@@ -322,8 +322,8 @@ Partial Public Class FrmItemHaraka
 
     Private Sub SlahiaDate_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles SlahiaDate.ButtonClick
         ' The click is marked so the Click event that follows does not also open the search.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ' Clearing goes through the Delete key path, so both ways of clearing behave the same.
             Me.SlahiaDate_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
@@ -371,7 +371,7 @@ Partial Public Class FrmItemHaraka
     Private Sub SlahiaDate_Click(sender As Object, e As EventArgs) Handles SlahiaDate.Click
         ' Swallows the Click raised by the delete button, which was already handled in
         ' ButtonClick.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
 
         If SlahiaDate.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             SlahiaDate_ButtonClick(Nothing, Nothing)
@@ -379,8 +379,8 @@ Partial Public Class FrmItemHaraka
     End Sub
 
     Private Sub StoreName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles StoreName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             Me.StoreName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -410,7 +410,7 @@ Partial Public Class FrmItemHaraka
     End Sub
 
     Private Sub StoreName_Click(sender As Object, e As EventArgs) Handles StoreName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
 
         If StoreName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             StoreName_ButtonClick(Nothing, Nothing)
@@ -418,8 +418,8 @@ Partial Public Class FrmItemHaraka
     End Sub
 
     Private Sub TreeCostName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles TreeCostName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             Me.TreeCostName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -449,7 +449,7 @@ Partial Public Class FrmItemHaraka
     End Sub
 
     Private Sub TreeCostName_Click(sender As Object, e As EventArgs) Handles TreeCostName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
 
         If TreeCostName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             TreeCostName_ButtonClick(Nothing, Nothing)

@@ -30,7 +30,7 @@ Partial Public Class FrmItemHaraka
         If OBJ.ToDec(TreeCostID.Text, Nothing) <> 0 Then Condition1 &= " AND a.TreeCostID=" & OBJ.ToDec(TreeCostID.Text, Nothing)
         Condition1 &= SilaDimensionTags.ProjectCondition("b.ProjectID", ProjectID.Text)
 
-        Condition1 &= SilaBranchScope.ReportFilter("b.BranchID", BranchID.Text)
+        Condition1 &= VelratoBranchScope.ReportFilter("b.BranchID", BranchID.Text)
         Condition = ""
         ' The date range is kept apart in Condition because the opening balance must add up
         ' everything before FromDate, not the movements inside the range.
@@ -98,7 +98,7 @@ Partial Public Class FrmItemHaraka
         Try
             ' The waste suffix is added only when the WasteOfIDNumber column exists. Any failure
             ' of this check just leaves the suffix off.
-            Dim wasteColumnDt As DataTable = Await SilaReadOnlyDataLoader.GetCachedDataTableAsync("Static.TblFatoraHaraka.WasteOfIDNumber", "SELECT CASE WHEN COL_LENGTH(N'dbo.TblFatoraHaraka',N'WasteOfIDNumber') IS NULL THEN 0 ELSE 1 END AS Ready", 30, Threading.CancellationToken.None)
+            Dim wasteColumnDt As DataTable = Await VelratoReadOnlyDataLoader.GetCachedDataTableAsync("Static.TblFatoraHaraka.WasteOfIDNumber", "SELECT CASE WHEN COL_LENGTH(N'dbo.TblFatoraHaraka',N'WasteOfIDNumber') IS NULL THEN 0 ELSE 1 END AS Ready", 30, Threading.CancellationToken.None)
             If wasteColumnDt IsNot Nothing AndAlso wasteColumnDt.Rows.Count = 1 AndAlso OBJ.ToDec(wasteColumnDt.Rows(0)("Ready"), Nothing) = 1D Then
                 ExtendedColumns = " + CASE WHEN a.WasteOfIDNumber IS NOT NULL THEN N' - هدر' ELSE N'' END"
             End If
@@ -112,9 +112,9 @@ Partial Public Class FrmItemHaraka
         ' These document-type exclusions are repeated in the opening-balance query. Keep both in
         ' step, or the opening balance will not match the listed rows.
         WhereCondition = " WHERE  s.DocumentType<>5 AND s.DocumentType<>17 AND s.DocumentType<>13 AND s.DocumentType<>18 AND s.StopFatoraHaraka<>1 AND b.Del<>1 AND a.ItemID=" & OBJ.ToDec(ItemID.Text, Nothing) & " "
-        Command = "SELECT " & UnityText & CMD & SQL & WhereCondition & Condition & Condition1 & " ORDER BY " & SilaInventoryValuationOrder.BuildSql(OBJ.SQLconn.ConnectionString, "b", "a")
+        Command = "SELECT " & UnityText & CMD & SQL & WhereCondition & Condition & Condition1 & " ORDER BY " & VelratoInventoryValuationOrder.BuildSql(OBJ.SQLconn.ConnectionString, "b", "a")
 
-        Dim dt As DataTable = Await SilaReadOnlyDataLoader.ExecuteDataTableAsync(Command, SqlParameters, 60, Nothing)
+        Dim dt As DataTable = Await VelratoReadOnlyDataLoader.ExecuteDataTableAsync(Command, SqlParameters, 60, Nothing)
         If searchVersion <> _searchVersion OrElse IsDisposed Then Exit Sub
 
         Dim restrictedSession As Boolean = SilaDocumentClassification.IsRestrictedSession()
@@ -125,7 +125,7 @@ Partial Public Class FrmItemHaraka
             Dim movementKmiaPayExpression As String = If(UnityExample = "", "a.KmiaPay", "CAST(a.KmiaPay/" & UnityExample & " AS decimal(28,6))")
             Dim hiddenTotalsCommand As String = "SELECT ISNULL(SUM(" & movementKmiaShraExpression & "),0) AS KmiaShra, ISNULL(SUM(" & movementKmiaPayExpression & "),0) AS KmiaPay" &
                                                SQL & WhereCondition & Condition & Condition1
-            Dim hiddenTotals As DataTable = Await SilaReadOnlyDataLoader.ExecuteBusinessDataTableAsync(hiddenTotalsCommand, SqlParameters, 60, Nothing)
+            Dim hiddenTotals As DataTable = Await VelratoReadOnlyDataLoader.ExecuteBusinessDataTableAsync(hiddenTotalsCommand, SqlParameters, 60, Nothing)
             If searchVersion <> _searchVersion OrElse IsDisposed Then Exit Sub
             If hiddenTotals.Rows.Count > 0 Then
                 SilaClassifiedStatementRows.AppendHiddenAmounts(dt, hiddenTotals.Rows(0), New String() {"KmiaShra", "KmiaPay"}, "DocumentTypeName")
@@ -156,7 +156,7 @@ Partial Public Class FrmItemHaraka
                             "AND s.StopFatoraHaraka<>1 AND b.Del<>1 "
         Dim restOfItem As Decimal = 0
         If hasFromDate Then
-            Dim Rest1 As DataTable = Await If(restrictedSession, SilaReadOnlyDataLoader.ExecuteBusinessDataTableAsync(CStr(SearchCmd), SqlParameters, 60, Nothing), SilaReadOnlyDataLoader.ExecuteDataTableAsync(CStr(SearchCmd), SqlParameters, 60, Nothing))
+            Dim Rest1 As DataTable = Await If(restrictedSession, VelratoReadOnlyDataLoader.ExecuteBusinessDataTableAsync(CStr(SearchCmd), SqlParameters, 60, Nothing), VelratoReadOnlyDataLoader.ExecuteDataTableAsync(CStr(SearchCmd), SqlParameters, 60, Nothing))
             If searchVersion <> _searchVersion OrElse IsDisposed Then Exit Sub
             If Rest1.Rows.Count > 0 Then restOfItem = CDec(OBJ.ToDec(Rest1.Rows(0)("ItemMelsavel"), Nothing))
         End If
@@ -172,11 +172,11 @@ Partial Public Class FrmItemHaraka
         If hasFromDate Then
             ' No opening row for an item that never moved and has a zero balance.
             If Has_Haraka = True OrElse (restOfItem <> 0) Then
-                SilaInventoryMovementReportHelper.InsertOpeningBalanceRow(dt, restOfItem)
+                VelratoInventoryMovementReportHelper.InsertOpeningBalanceRow(dt, restOfItem)
             End If
         End If
         ' Runs after the opening row is inserted, so the running balance starts from it.
-        SilaInventoryMovementReportHelper.RecalculateRunningBalance(dt)
+        VelratoInventoryMovementReportHelper.RecalculateRunningBalance(dt)
         BindReportGrid(dt)
         ' The applied filter title changes only after a search succeeds.
         _appliedReportFilterTitle = appliedReportFilterTitle
@@ -199,7 +199,7 @@ Partial Public Class FrmItemHaraka
                 memoryFailure = memoryFailure.InnerException
             Loop
             If memoryFailure IsNot Nothing Then
-                SilaFailureDiagnostics.Capture(ex, NameOf(FrmItemHaraka) & "." & NameOf(BtnSearch_Click), "", Nothing)
+                VelratoFailureDiagnostics.Capture(ex, NameOf(FrmItemHaraka) & "." & NameOf(BtnSearch_Click), "", Nothing)
                 XtraMessageBox.Show(Me, "حركات هذا الصنف كثيرة جدًا فلم تكمل القراءة. حدّد «من تاريخ/إلى تاريخ» أقصر ثم أعد البحث.",
                                     "تنبيــه", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Else

@@ -22,7 +22,7 @@ Partial Public Class FrmItemHaraka
             If String.IsNullOrWhiteSpace(barcode) OrElse Not CanEditReportItemSelection() OrElse Not IsCurrentItemSelectionRequest(connectionString, requestRevision) Then Exit Sub
             filterGuard = SilaReportFilterPresentation.SuspendInputs(ReportFilterLayout, ReportDrawerLayout, PanelControl1)
 
-            Dim itemId As Long = Await VelratoInventoryReportQueryPolicy.ResolveBarcodeItemIdAsync(barcode)
+            Dim itemId As Long = Await SilaInventoryReportQueryPolicy.ResolveBarcodeItemIdAsync(barcode)
 
             ' Unlock the filters before the warning or the selection is applied; clearing the
             ' variable stops Finally from disposing it a second time.

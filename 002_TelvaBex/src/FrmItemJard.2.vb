@@ -6,7 +6,7 @@ Partial Public Class FrmItemJard
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
         ' The flag must be set before Close, because Close raises FormClosing and FormClosed, and
         ' those overrides read it to skip their base calls.
-        If VelratoReferenceMode.Active AndAlso VelratoReferenceMode.RefuseScreen(Me) Then
+        If SilaReferenceMode.Active AndAlso SilaReferenceMode.RefuseScreen(Me) Then
             _referenceRefused = True
             Me.Close()
             ' Exiting before MyBase.OnLoad means Load handlers never run for a refused form.

@@ -114,7 +114,7 @@ SkipSlahiaDate:
         ' A book can come from an explicit sheet ID, or be chosen among the books of
         ' FormType_Number. With neither set, the form closes.
         If DocumentType_Sheet <> 0 Then
-            sheetTable = OBJ.GetDataTable("SELECT * FROM TblSheet WHERE Del<>1 AND SheetID=" & DocumentType_Sheet & SilaBranchScope.BookCondition("BranchID"))
+            sheetTable = OBJ.GetDataTable("SELECT * FROM TblSheet WHERE Del<>1 AND SheetID=" & DocumentType_Sheet & VelratoBranchScope.BookCondition("BranchID"))
             If IsNothing(sheetTable) OrElse sheetTable.Rows.Count = 0 Then
                 XtraMessageBox.Show("يجـب تكوين دفـتـر أولا", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Me.Close()
@@ -125,7 +125,7 @@ SkipSlahiaDate:
                 TblFatoraNo = sheetTable.Rows(0).Item("TblNoName")
             End If
         ElseIf FormType_Number <> 0 Then
-            Dim bookWhere As String = SilaBranchScope.BookCondition("BranchID")
+            Dim bookWhere As String = VelratoBranchScope.BookCondition("BranchID")
             ' A non-zero user only sees books assigned to that user's group.
             If OBJ.ToDec(User, Nothing) <> 0 Then
                 bookWhere &= " AND SheetID IN (SELECT SheetID FROM TblGroupAndSheet WHERE GroupNo=(SELECT GroupNo FROM TblUser WHERE UserNo=" & User & "))"
@@ -141,7 +141,7 @@ SkipSlahiaDate:
                 ' the form.
                 If SheetCountTemp > 1 Then
                     Dim searchForm As New FrmSearch
-                    searchForm.Query = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5 FROM TblSheet WHERE Del<>1 AND DocumentType=" & FormType_Number & bookWhere & SilaInvoiceStartupCache.BookOrderBy("BranchID", "SheetID")
+                    searchForm.Query = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5 FROM TblSheet WHERE Del<>1 AND DocumentType=" & FormType_Number & bookWhere & VelratoInvoiceStartupCache.BookOrderBy("BranchID", "SheetID")
                     searchForm.GridView1.Columns.ColumnByName("colName").Caption = "اسـم الدفتر"
                     searchForm.Height = 400
 
@@ -156,7 +156,7 @@ SkipSlahiaDate:
                         TblFatoraNo = searchForm.ReturnedCol5
                         ' Re-reads the chosen book so that sheetTable.Rows(0), used for the
                         ' settings below, is that book and not the first row of the list.
-                        sheetTable = OBJ.GetDataTable("SELECT * FROM TblSheet WHERE Del<>1 AND SheetID=" & DocumentType_Sheet & SilaBranchScope.BookCondition("BranchID"))
+                        sheetTable = OBJ.GetDataTable("SELECT * FROM TblSheet WHERE Del<>1 AND SheetID=" & DocumentType_Sheet & VelratoBranchScope.BookCondition("BranchID"))
                         If IsNothing(sheetTable) OrElse sheetTable.Rows.Count = 0 Then
                             XtraMessageBox.Show("يجـب إختـيار دفـتـر أولا", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                             Me.Close()
@@ -186,7 +186,7 @@ SkipSlahiaDate:
             Dim tempDocumentType As Long = OBJ.ToDec(DocumentType_Sheet, Nothing)
             ' A missing or NULL BranchID column counts as branch 0.
             Dim tempSheetBranchID As Long = If(sheetTable.Columns.Contains("BranchID") AndAlso Not IsDBNull(sheetTable.Rows(0).Item("BranchID")), OBJ.ToDec(sheetTable.Rows(0).Item("BranchID"), Nothing), 0L)
-            If SilaBranchScope.IsOtherBranchBook(tempSheetBranchID) Then
+            If VelratoBranchScope.IsOtherBranchBook(tempSheetBranchID) Then
                 ' BeginInvoke delays the message until Load has finished.
                 Me.BeginInvoke(New Action(AddressOf ShowMasterBookBranchModeMessage))
             End If
@@ -194,7 +194,7 @@ SkipSlahiaDate:
         End Try
 
         LblTitel.Text = SelectedSheetName
-        SilaDocumentClassificationBinding.Attach(Me, ClassificationEditor,
+        VelratoDocumentClassificationBinding.Attach(Me, ClassificationEditor,
             Function() New VelratoDocumentClassificationIdentity("invoice", OBJ.ToDec(FatoraID.Text, Nothing), OBJ.ToDec(DocumentType_Sheet, Nothing)),
             Function() "",
             Sub(ByVal stored As SilaDocumentClassificationLevel)

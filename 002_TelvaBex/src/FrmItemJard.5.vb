@@ -18,7 +18,7 @@ Partial Public Class FrmItemJard
         ' On a branch database, RefuseSeededDocument can block the save.
         If VelratoBranchMode.IsBranchDatabase AndAlso
             VelratoBranchMode.RefuseSeededDocument(Me,
-                VelratoBranchHeader.Invoice,
+                SilaBranchHeader.Invoice,
                 OBJ.ToDec(FatoraID.Text),
                 CLng(DocumentType_Sheet)) Then Exit Sub
 
@@ -64,7 +64,7 @@ Partial Public Class FrmItemJard
 
             ' Only back-dated counts are checked for later movements. Answering anything but Yes
             ' cancels the save before any posting.
-            If countDate < Now.Date AndAlso VelratoItemJardPostingService.HasMovementAfterDate(OBJ.ToDec(ItemID.Text),
+            If countDate < Now.Date AndAlso SilaItemJardPostingService.HasMovementAfterDate(OBJ.ToDec(ItemID.Text),
                                                                                             OBJ.ToDec(StoreID.Text),
                                                                                             selectedSlahiaDate,
                                                                                             countDate,
@@ -72,7 +72,7 @@ Partial Public Class FrmItemJard
                                                                                             CLng(DocumentType_Sheet)) Then _
                 If XtraMessageBox.Show("بعد تاريخ هذا الجرد حركات على الأصناف؛ سيُحسب الفرق عند تاريخ الجرد وتبقى الحركات اللاحقة كما هي. متابعة؟", "جرد بتاريخ سابق", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) <> DialogResult.Yes Then Exit Sub
 
-            Dim request As New VelratoItemJardPostRequest() With {
+            Dim request As New SilaItemJardPostRequest() With {
                 .ExistingFatoraID = OBJ.ToDec(FatoraID.Text),
                 .SheetID = CLng(DocumentType_Sheet),
                 .SheetName = SelectedSheetName,
@@ -91,11 +91,11 @@ Partial Public Class FrmItemJard
                 .GarmetraAmalID = OBJ.ToDec(GarmetraAmalID.Text),
                 .GarmetraAmalHarakaType = OBJ.ToDec(GarmetraAmalHarakaType.SelectedIndex),
                 .CountDate = countDate,
-                .DocumentClassification = If(VelratoDocumentClassification.LabelEnabled() AndAlso OBJ.ToDec(FatoraID.Text) = 0, CType(ClassificationEditor.Level, SilaDocumentClassificationLevel?), Nothing)
+                .DocumentClassification = If(SilaDocumentClassification.LabelEnabled() AndAlso OBJ.ToDec(FatoraID.Text) = 0, CType(ClassificationEditor.Level, SilaDocumentClassificationLevel?), Nothing)
             }
 
             Dim saveState As SilaSaveStatusOperation = SaveStatus.BeginOperation()
-            Dim postResult As VelratoItemJardPostResult = VelratoItemJardPostingService.Post(request)
+            Dim postResult As SilaItemJardPostResult = SilaItemJardPostingService.Post(request)
             ' Writing back the posted ids lets the history entry and any later edit refer to the
             ' saved document.
             FatoraID.Text = postResult.FatoraID.ToString
@@ -175,7 +175,7 @@ Partial Public Class FrmItemJard
         Dim selectedSlahiaDate As Date? = Nothing
         If CurrentItemHasSlahia AndAlso IsDate(SlahiaDate.Text) Then selectedSlahiaDate = CDate(SlahiaDate.Text).Date
 
-        Dim countDateBalance As Decimal = VelratoItemJardPostingService.ReadBookBalanceAtDate(OBJ.ToDec(ItemID.Text),
+        Dim countDateBalance As Decimal = SilaItemJardPostingService.ReadBookBalanceAtDate(OBJ.ToDec(ItemID.Text),
                                                                                            OBJ.ToDec(StoreID.Text),
                                                                                            selectedSlahiaDate,
                                                                                            countDate,
@@ -206,7 +206,7 @@ Partial Public Class FrmItemJard
         If OBJ.ToDec(ItemID.Text) = 0 Then Exit Sub
 
         FatoraID.Text = OBJ.ToDec(countDr("FatoraID"))
-        ClassificationEditor.Level = VelratoItemJardPostingService.ReadClassification(selectedJardFatoraId, OBJ.ToDec(DocumentType_Sheet))
+        ClassificationEditor.Level = SilaItemJardPostingService.ReadClassification(selectedJardFatoraId, OBJ.ToDec(DocumentType_Sheet))
         QaidID.Text = OBJ.ToDec(countDr("QaidID"))
         DocumentDate.EditValue = CDate(countDr("DocumentDate")).Date
 

@@ -32,7 +32,7 @@ Partial Public Class FrmItemJard
         ' Set after PrepareRightToLeft so the link ends up right-to-left whatever the helper sets.
         link1.RightToLeftLayout = True
 
-        SilaReportFrame.Apply(link1, BuildPrintFrame())
+        VelratoReportFrame.Apply(link1, BuildPrintFrame())
 
         Printing_system1.ExportOptions.PrintPreview.DefaultFileName = "تسويات جردية"
 
@@ -235,7 +235,7 @@ Partial Public Class FrmItemJard
             ' The lambda compares the connection string captured before the dialog with the
             ' current one. The returned guard decides later whether the selection may still be
             ' applied to these editors.
-            Dim CancelSearchItemEditorOpen = SilaItemPickerEditorSupport.CaptureSelectionGuard(ItemName, Function() SearchItemConnectionString.Equals(If(OBJ.SQLconn Is Nothing, "", OBJ.SQLconn.ConnectionString)), ItemID, TxtItemBarcode, UnitID, StoreID)
+            Dim CancelSearchItemEditorOpen = VelratoItemPickerEditorSupport.CaptureSelectionGuard(ItemName, Function() SearchItemConnectionString.Equals(If(OBJ.SQLconn Is Nothing, "", OBJ.SQLconn.ConnectionString)), ItemID, TxtItemBarcode, UnitID, StoreID)
 
             ' Cleared so closing the picker without a choice is not read as an earlier pick.
             TempFrmSearchItem.ItemID = 0
@@ -307,8 +307,8 @@ Partial Public Class FrmItemJard
 
         ' The delete button is marked so the Click that follows is consumed and does not reopen
         ' the picker.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeCostName_KeyDown(sender, New System.Windows.Forms.KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -343,7 +343,7 @@ Partial Public Class FrmItemJard
     End Sub
     Private Sub TreeCostName_Click(sender As Object, e As EventArgs) Handles TreeCostName.Click
 
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Exit Sub
         End If
 
@@ -354,8 +354,8 @@ Partial Public Class FrmItemJard
     End Sub
     Private Sub UnitName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles UnitName.ButtonClick
 
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             UnitName_KeyDown(sender, New System.Windows.Forms.KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -419,7 +419,7 @@ Partial Public Class FrmItemJard
     End Sub
     Private Sub UnitName_Click(sender As Object, e As EventArgs) Handles UnitName.Click
 
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Exit Sub
         End If
 
@@ -447,7 +447,7 @@ Partial Public Class FrmItemJard
                 KmiaType.Text = ""
                 Exit Sub
             End If
-            Dim inventoryResult = SilaInventoryCountCalculator.Calculate(OBJ.ToDec(StoreMelsavel.Text), OBJ.ToDec(FatoraKmia.Text), OBJ.ToDec(UnitKmia.Text), OBJ.ToDec(ItemCost.Text))
+            Dim inventoryResult = VelratoInventoryCountCalculator.Calculate(OBJ.ToDec(StoreMelsavel.Text), OBJ.ToDec(FatoraKmia.Text), OBJ.ToDec(UnitKmia.Text), OBJ.ToDec(ItemCost.Text))
             Kmia.Text = inventoryResult.PhysicalBaseQuantity.ToString("0.000")
             JardCost.Text = inventoryResult.SelectedUnitCost.ToString("0.000000")
             Ajez.Text = inventoryResult.ShortageQuantity.ToString("0.000")

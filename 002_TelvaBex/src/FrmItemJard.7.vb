@@ -6,8 +6,8 @@ Partial Public Class FrmItemJard
 
     Private Sub SlahiaDate_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles SlahiaDate.ButtonClick
 
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ' Delete-button clicks are routed through the Delete key path. The mark makes the
             ' Click handler that follows skip opening the picker for the same press.
             SlahiaDate_KeyDown(sender, New KeyEventArgs(Keys.Delete))
@@ -128,7 +128,7 @@ Partial Public Class FrmItemJard
     Private Sub SlahiaDate_Click(sender As Object, e As EventArgs) Handles SlahiaDate.Click
         ' Returns early when the press was already handled as a delete-button click, so clearing
         ' does not reopen the picker.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         ' In Standard style the user types the value, so a click must not open the picker.
         If SlahiaDate.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then Exit Sub
         Call SlahiaDate_ButtonClick(Nothing, Nothing)
@@ -142,8 +142,8 @@ Partial Public Class FrmItemJard
 
     Private Sub StoreName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles StoreName.ButtonClick
 
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             StoreName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
@@ -153,7 +153,7 @@ Partial Public Class FrmItemJard
         Dim FrmSearchObj As FrmSearch = New FrmSearch()
         ' WHERE 1=1 lets the branch condition be appended as it is, whether or not it adds a
         ' filter.
-        Dim tQuery As String = "SELECT StoreID AS i, StoreID AS no, StoreName AS name FROM TblStore" & " WHERE 1=1" & SilaBranchScope.SheetCondition("BranchID") & " "
+        Dim tQuery As String = "SELECT StoreID AS i, StoreID AS no, StoreName AS name FROM TblStore" & " WHERE 1=1" & VelratoBranchScope.SheetCondition("BranchID") & " "
         FrmSearchObj.Query = tQuery
         FrmSearchObj.GridView1.Columns.ColumnByName("colName").Caption = "اسم المخـزن"
         FrmSearchObj.ShowDialog()
@@ -192,7 +192,7 @@ Partial Public Class FrmItemJard
     End Sub
 
     Private Sub StoreName_Click(sender As Object, e As EventArgs) Handles StoreName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If StoreName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then Exit Sub
         Call StoreName_ButtonClick(Nothing, Nothing)
     End Sub
@@ -205,9 +205,9 @@ Partial Public Class FrmItemJard
 
         ' A reserved balance above zero is highlighted.
         If OBJ.ToDec(StoreMelsavelHajez.Text) > 0 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(StoreMelsavelHajez, Color.LightBlue)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(StoreMelsavelHajez, Color.LightBlue)
         Else
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(StoreMelsavelHajez, Nothing)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(StoreMelsavelHajez, Nothing)
         End If
 
     End Sub
@@ -254,8 +254,8 @@ Partial Public Class FrmItemJard
 
     Private Sub GarmetraAmalName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles GarmetraAmalName.ButtonClick
 
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             GarmetraAmalName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
@@ -308,7 +308,7 @@ Partial Public Class FrmItemJard
     End Sub
 
     Private Sub GarmetraAmalName_Click(sender As Object, e As EventArgs) Handles GarmetraAmalName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If GarmetraAmalName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then Exit Sub
         Call GarmetraAmalName_ButtonClick(Nothing, Nothing)
     End Sub
@@ -317,13 +317,13 @@ Partial Public Class FrmItemJard
 
         ' States 0 to 3 each get a colour. Any other value leaves the previous colour in place.
         If OBJ.ToDec(GarmetraAmalState.Text) = 0 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Nothing)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Nothing)
         ElseIf OBJ.ToDec(GarmetraAmalState.Text) = 1 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.Orange)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.Orange)
         ElseIf OBJ.ToDec(GarmetraAmalState.Text) = 2 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.MediumSeaGreen)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.MediumSeaGreen)
         ElseIf OBJ.ToDec(GarmetraAmalState.Text) = 3 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.LightCoral)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.LightCoral)
         End If
 
     End Sub

@@ -92,9 +92,9 @@ Partial Public Class FrmItemJardMemo
             If _noBook Then Return
             If String.Equals(CurrentSessionStatus, "Approved", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(CurrentSessionStatus, "Cancelled", StringComparison.OrdinalIgnoreCase) Then Return
 
-            Dim availableSheets = SilaInvoiceStartupCache.GetSheetsByFormType(
+            Dim availableSheets = VelratoInvoiceStartupCache.GetSheetsByFormType(
                 FormType_Number,
-                SilaInvoiceStartupCache.BuildSheetUserFilter())
+                VelratoInvoiceStartupCache.BuildSheetUserFilter())
 
             ' A single permitted book leaves nothing to switch to.
             If availableSheets Is Nothing OrElse availableSheets.Rows.Count <= 1 Then
@@ -128,8 +128,8 @@ Partial Public Class FrmItemJardMemo
     End Sub
 
     Private Async Sub StoreName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles StoreName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ' The delete button goes through the Delete-key path, so both ways of clearing the
             ' warehouse behave the same.
             StoreName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
@@ -137,7 +137,7 @@ Partial Public Class FrmItemJardMemo
         End If
         If Not StoreName.Enabled Then Return
         Dim Frm As New FrmSearch
-        Dim DSML = "SELECT StoreID AS i, StoreID AS no, StoreName AS name FROM TblStore WHERE 1=1" & SilaBranchScope.SheetCondition("BranchID")
+        Dim DSML = "SELECT StoreID AS i, StoreID AS no, StoreName AS name FROM TblStore WHERE 1=1" & VelratoBranchScope.SheetCondition("BranchID")
         Frm.Query = DSML
         Frm.GridView1.Columns.ColumnByName("colName").Caption = "اسم المخزن"
         Frm.ShowDialog()

@@ -101,7 +101,7 @@ Partial Public Class FrmItemJardMemo
                 .TreeCostID = OBJ.ToDec(TreeCostID.Text, Nothing),
                 .CanCreateItems = IsNothing(UserDr) OrElse OBJ.ToDec(UserDr("BarItem"), Nothing) <> 0
             }
-            Using fin As New FrmSmartImport(New VelratoItemJardMemoImportProfile(), host)
+            Using fin As New FrmSmartImport(New SilaItemJardMemoImportProfile(), host)
                 fin.ShowDialog(Me)
             End Using
             ' Reset and reload run even when the import dialog was cancelled.

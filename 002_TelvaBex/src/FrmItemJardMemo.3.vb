@@ -184,7 +184,7 @@ Partial Public Class FrmItemJardMemo
     Private Function LoadInitialSheet() As Boolean
         ' A sheet set by the caller skips the book lookup and the picker.
         If DocumentType_Sheet <> 0 Then Return LoadSheetIntoFields(DocumentType_Sheet, True)
-        Dim tblSheet As DataTable = SilaInvoiceStartupCache.GetSheetsByFormType(FormType_Number, SilaInvoiceStartupCache.BuildSheetUserFilter())
+        Dim tblSheet As DataTable = VelratoInvoiceStartupCache.GetSheetsByFormType(FormType_Number, VelratoInvoiceStartupCache.BuildSheetUserFilter())
         ' Having no book still returns True. The form opens in its no-book state instead of
         ' closing.
         If tblSheet Is Nothing OrElse tblSheet.Rows.Count = 0 Then
@@ -227,7 +227,7 @@ Partial Public Class FrmItemJardMemo
         Dim Qry As String
         ' The column aliases i, no, name and Col5 line up with the FrmSearch columns that are
         ' captioned and shown below.
-        Qry = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5 FROM TblSheet WHERE Del<>1 AND DocumentType=24" & SilaInvoiceStartupCache.BuildSheetUserFilter() & SilaInvoiceStartupCache.BookOrderBy("BranchID", "SheetID")
+        Qry = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5 FROM TblSheet WHERE Del<>1 AND DocumentType=24" & VelratoInvoiceStartupCache.BuildSheetUserFilter() & VelratoInvoiceStartupCache.BookOrderBy("BranchID", "SheetID")
         Dim Srch As New FrmSearch
         Srch.Query = Qry
         Srch.GridView1.Columns.ColumnByName("colName").Caption = "اسم الدفتر"
@@ -240,12 +240,12 @@ Partial Public Class FrmItemJardMemo
     End Function
 
     Private Sub ShowBookBranchNoticeOnce(sheetId As Long, sheetBranchId As Long)
-        If Not SilaBranchScope.IsOtherBranchBook(sheetBranchId) Then Return
+        If Not VelratoBranchScope.IsOtherBranchBook(sheetBranchId) Then Return
         Try
             ' BeginInvoke lets the warning appear after the current load step finishes instead of
             ' blocking it. If the call fails, for example because the window handle does not exist
             ' yet, the notice is dropped and loading carries on.
-            BeginInvoke(Sub() SilaActionForm.Warn("أنت تعمل في دفتر مذكرة جرد لفرع آخر (" & SilaBranchScope.BookBranchLabel(sheetBranchId) & ")."))
+            BeginInvoke(Sub() SilaActionForm.Warn("أنت تعمل في دفتر مذكرة جرد لفرع آخر (" & VelratoBranchScope.BookBranchLabel(sheetBranchId) & ")."))
         Catch
         End Try
     End Sub

@@ -303,7 +303,7 @@ Partial Public Class FrmItemJardMemo
                 _saveErrors.Remove(chunkRequest.Key)
                 ' Warnings are matched by ItemID and only the first match is kept, so several unit
                 ' rows of one item get the same warning.
-                Dim warning As VelratoItemJardMemoSaveWarning = outcome.Warnings.FirstOrDefault(Function(w) w.ItemID = chunkRequest.ItemID)
+                Dim warning As SilaItemJardMemoSaveWarning = outcome.Warnings.FirstOrDefault(Function(w) w.ItemID = chunkRequest.ItemID)
                 If warning IsNot Nothing Then
                     _saveWarnings(chunkRequest.Key) = warning.Text
                 Else
@@ -475,7 +475,7 @@ Partial Public Class FrmItemJardMemo
         ' This runs first, while the current memo's fields are still set.
         ClassificationEditor.FlushPending()
         Using SaveStatus.BeginLoading()
-            VelratoDeletedDocumentUi.Apply(Me, False)
+            SilaDeletedDocumentUi.Apply(Me, False)
             CurrentSessionDeleted = False
             SavedClassification = SilaDocumentClassificationLevel.Normal
             ClassificationEditor.Level = SavedClassification

@@ -201,7 +201,7 @@ Partial Public Class FrmItemJardMemo
 
         ' Any calculation failure leaves the status bar unchanged.
         Try
-            res = SilaInventoryCountCalculator.Calculate(
+            res = VelratoInventoryCountCalculator.Calculate(
                 CDec(OBJ.ToDec(ItemMelsavel.Text, Nothing)),
                 EffectiveCountedQuantity(CDec(OBJ.ToDec(CalcQema(PhysicalKmia.Text), Nothing))),
                 CDec(OBJ.ToDec(UnitKmia.Text, Nothing)),

@@ -62,7 +62,7 @@ Partial Public Class FrmItemJardMemo
     Private Sub FrmItemJardMemo_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         ' Without a memo book only Escape is handled; every other shortcut is ignored.
         If _noBook Then
-            If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then Me.Close()
+            If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then Me.Close()
             Exit Sub
         End If
         ' While a session number is being typed, Escape restores the loaded number and goes no
@@ -98,7 +98,7 @@ Partial Public Class FrmItemJardMemo
             BtnDeleteLine_Click(Nothing, Nothing)
         ElseIf e.Control AndAlso e.KeyCode = Keys.Enter Then
             BtnApprove_Click(Nothing, Nothing)
-        ElseIf e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        ElseIf e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             Me.Close()
         End If
     End Sub
@@ -208,7 +208,7 @@ Partial Public Class FrmItemJardMemo
 
     Private Async Sub FrmItemJardMemo_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         SilaDocumentStateMark.Attach(Me, GridControl1, LblTitel, New Control() {DeletedDocumentLable})
-        SilaDocumentClassificationBinding.Attach(Me, ClassificationEditor,
+        VelratoDocumentClassificationBinding.Attach(Me, ClassificationEditor,
             Function() New VelratoDocumentClassificationIdentity("countmemo", CLng(TelvaBexModule.OBJ.ToDec(SessionID.Text, Nothing)), 0),
             Function() If(CurrentSessionDeleted, "المستند محذوف.", ""),
             Sub(stored) SavedClassification = stored,
@@ -335,7 +335,7 @@ Partial Public Class FrmItemJardMemo
             End If
 
             ' The session cache is cleared so the loader sees the newly created book.
-            SilaReadOnlyDataLoader.ClearSessionCache()
+            VelratoReadOnlyDataLoader.ClearSessionCache()
             IsLoading = True
             Dim loaded As Boolean
             Try

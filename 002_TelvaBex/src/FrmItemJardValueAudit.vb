@@ -70,13 +70,13 @@ Public Class FrmItemJardValueAudit
         Dim status = Convert.ToString(GridView1.GetRowCellValue(e.RowHandle, "CorrectionStatus")).Trim
         If status = "تم التصحيح" Then
             e.Appearance.BackColor = Color.FromArgb(232, 245, 233)
-            SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+            VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
         ElseIf status = "جاهز للتصحيح" Then
             e.Appearance.BackColor = Color.FromArgb(255, 235, 238)
-            SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+            VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
         Else
             e.Appearance.BackColor = Color.FromArgb(255, 236, 179)
-            SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+            VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
         End If
     End Sub
 

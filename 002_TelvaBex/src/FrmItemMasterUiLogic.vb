@@ -40,12 +40,12 @@ Public NotInheritable Class FrmItemMasterUiLogic
     End Function
 
     Public Shared Function DecideCodeSave(isNewItem As Boolean, itemCode As String, selectedSeriesAllowsManual As Boolean) As FrmItemCodeSaveDecision
-        Dim normalized As String = VelratoItemMasterCore.NormalizeItemCode(itemCode)
+        Dim normalized As String = SilaItemMasterCore.NormalizeItemCode(itemCode)
         ' This runs before validation, so a blank code on a new item means Automatic numbering and
         ' is never reported as Invalid.
         If isNewItem AndAlso normalized = "" Then Return Decision(FrmItemCodeSaveDecisionStatus.Automatic, "", "")
 
-        Dim validation = VelratoItemMasterCore.ValidateItemCode(normalized)
+        Dim validation = SilaItemMasterCore.ValidateItemCode(normalized)
         If Not validation.IsValid Then Return Decision(FrmItemCodeSaveDecisionStatus.Invalid, validation.NormalizedCode, validation.Message)
         If isNewItem AndAlso Not selectedSeriesAllowsManual Then Return Decision(FrmItemCodeSaveDecisionStatus.ManualNotAllowed, validation.NormalizedCode, "ITEM_CODE_SERIES_MANUAL_NOT_ALLOWED")
         ' For an existing item, any valid code is ProtectExisting; the series manual flag is
@@ -54,7 +54,7 @@ Public NotInheritable Class FrmItemMasterUiLogic
     End Function
 
     Public Shared Function DisplayLookupName(friendlyName As String, isActive As Boolean) As String
-        Dim normalized As String = VelratoItemMasterCore.NormalizeLegacyDisplayName(friendlyName)
+        Dim normalized As String = SilaItemMasterCore.NormalizeLegacyDisplayName(friendlyName)
         If normalized = "" Then Return ""
         Return If(isActive, normalized, normalized & " (موقوف)")
     End Function
@@ -63,7 +63,7 @@ Public NotInheritable Class FrmItemMasterUiLogic
         If parts Is Nothing Then Return ""
         Dim visibleParts As New List(Of String)()
         For Each part In parts
-            Dim normalized As String = VelratoItemMasterCore.NormalizeLegacyDisplayName(part)
+            Dim normalized As String = SilaItemMasterCore.NormalizeLegacyDisplayName(part)
             If normalized <> "" Then visibleParts.Add(normalized)
         Next
         Return String.Join(" ", visibleParts.ToArray())
@@ -153,7 +153,7 @@ Public NotInheritable Class FrmItemMasterUiLogic
         Dim preview As String = ""
         Try
             ' A NextNumber below 1 is previewed as 1.
-            preview = VelratoItemMasterCore.FormatSeriesCode(value.Prefix, Math.Max(1L, value.NextNumber), value.DigitCount, value.Suffix)
+            preview = SilaItemMasterCore.FormatSeriesCode(value.Prefix, Math.Max(1L, value.NextNumber), value.DigitCount, value.Suffix)
         Catch ex As Exception
             ' The fallback clamps the digits to 1..10. For example, prefix "A", DigitCount 4 and
             ' an empty suffix give "A0000".

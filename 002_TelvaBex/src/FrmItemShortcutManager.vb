@@ -411,7 +411,7 @@ Public Class FrmItemShortcutManager
         Try
             ' Read before the reload so FillPages can refocus the same page afterwards.
             Dim previousPageID = SelectedPageID()
-            Dim loadedSet = Await VelratoItemShortcutService.LoadSetAsync(CurrentSheetID())
+            Dim loadedSet = Await SilaItemShortcutService.LoadSetAsync(CurrentSheetID())
             If IsDisposed OrElse Disposing Then Exit Function
             _loadedSet = loadedSet
             ' With no set or an outdated schema, both grids are cleared. Commands that need a
@@ -485,7 +485,7 @@ Public Class FrmItemShortcutManager
         Dim sheetId = SheetOrNull()
         Dim userNo = MedicalClinicalSql.UserNo()
         Dim trimmedName = newName.Trim()
-        Await RunWriteAsync(Sub() VelratoItemShortcutService.AddPage(connectionString, sheetId, trimmedName, userNo),
+        Await RunWriteAsync(Sub() SilaItemShortcutService.AddPage(connectionString, sheetId, trimmedName, userNo),
                             "أُضيفت صفحة جديدة.")
     End Sub
 
@@ -500,7 +500,7 @@ Public Class FrmItemShortcutManager
         Dim connectionString = MedicalClinicalSql.ConnectionString
         Dim userNo = MedicalClinicalSql.UserNo()
         Dim trimmedName = newName.Trim()
-        Await RunWriteAsync(Sub() VelratoItemShortcutService.RenamePage(connectionString, pageID, trimmedName, userNo),
+        Await RunWriteAsync(Sub() SilaItemShortcutService.RenamePage(connectionString, pageID, trimmedName, userNo),
                             "عُدل اسم الصفحة.")
     End Sub
 
@@ -518,10 +518,10 @@ Public Class FrmItemShortcutManager
             Dim connectionString = MedicalClinicalSql.ConnectionString
             Dim userNo = MedicalClinicalSql.UserNo()
             If wantButton Then
-                Await RunWriteAsync(Sub() VelratoItemShortcutService.SetButtonColor(connectionString, buttonID,
+                Await RunWriteAsync(Sub() SilaItemShortcutService.SetButtonColor(connectionString, buttonID,
                                                                                  argb, userNo), "غيّر لون الاختصار.")
             Else
-                Await RunWriteAsync(Sub() VelratoItemShortcutService.SetPageColor(connectionString, pageID,
+                Await RunWriteAsync(Sub() SilaItemShortcutService.SetPageColor(connectionString, pageID,
                                                                                argb, userNo), "غيّر لون الصفحة.")
             End If
         End Using
@@ -532,7 +532,7 @@ Public Class FrmItemShortcutManager
         If pageID <= 0 OrElse Not Confirm("هل تريد حذف الصفحة المحددة وكل اختصاراتها؟") Then Exit Sub
         Dim connectionString = MedicalClinicalSql.ConnectionString
         Dim userNo = MedicalClinicalSql.UserNo()
-        Await RunWriteAsync(Sub() VelratoItemShortcutService.DeletePage(connectionString, pageID, userNo),
+        Await RunWriteAsync(Sub() SilaItemShortcutService.DeletePage(connectionString, pageID, userNo),
                             "حُذفت الصفحة.")
     End Sub
 
@@ -541,7 +541,7 @@ Public Class FrmItemShortcutManager
         If buttonID <= 0 OrElse Not Confirm("هل تريد حذف الاختصار المحدد؟") Then Exit Sub
         Dim connectionString = MedicalClinicalSql.ConnectionString
         Dim userNo = MedicalClinicalSql.UserNo()
-        Await RunWriteAsync(Sub() VelratoItemShortcutService.RemoveButton(connectionString, buttonID, userNo),
+        Await RunWriteAsync(Sub() SilaItemShortcutService.RemoveButton(connectionString, buttonID, userNo),
                             "حُذف الاختصار.")
     End Sub
 
@@ -567,7 +567,7 @@ Public Class FrmItemShortcutManager
         order.Insert(target, pageID)
         Dim connectionString = MedicalClinicalSql.ConnectionString
         Dim userNo = MedicalClinicalSql.UserNo()
-        Await RunWriteAsync(Sub() VelratoItemShortcutService.ReorderPages(connectionString, order, userNo),
+        Await RunWriteAsync(Sub() SilaItemShortcutService.ReorderPages(connectionString, order, userNo),
                             "غيّر ترتيب الصفحات.")
     End Sub
 
@@ -587,7 +587,7 @@ Public Class FrmItemShortcutManager
         order.Insert(target, buttonID)
         Dim connectionString = MedicalClinicalSql.ConnectionString
         Dim userNo = MedicalClinicalSql.UserNo()
-        Await RunWriteAsync(Sub() VelratoItemShortcutService.ReorderButtons(connectionString, pageID, order, userNo),
+        Await RunWriteAsync(Sub() SilaItemShortcutService.ReorderButtons(connectionString, pageID, order, userNo),
                             "غيّر ترتيب الاختصارات.")
     End Sub
 
@@ -624,7 +624,7 @@ Public Class FrmItemShortcutManager
         Dim connectionString = MedicalClinicalSql.ConnectionString
         Dim userNo = MedicalClinicalSql.UserNo()
         Dim itemIDs = selectedItems.ToArray()
-        Await RunWriteAsync(Sub() VelratoItemShortcutService.AddItems(connectionString, pageID, itemIDs, userNo),
+        Await RunWriteAsync(Sub() SilaItemShortcutService.AddItems(connectionString, pageID, itemIDs, userNo),
                             "أُضيفت الأصناف إلى الصفحة.")
         ' Cleared so a later reload does not act on the item again.
         FocusItemID = 0
@@ -642,7 +642,7 @@ Public Class FrmItemShortcutManager
         If category Is Nothing OrElse Not category.WasSelected OrElse category.CategoryID <= 0 Then Exit Sub
 
         Dim connectionString = MedicalClinicalSql.ConnectionString
-        Dim itemIDs = VelratoItemShortcutService.ReadCategoryItemIds(connectionString, category.CategoryID)
+        Dim itemIDs = SilaItemShortcutService.ReadCategoryItemIds(connectionString, category.CategoryID)
         If itemIDs.Length = 0 Then
             StatusLabel.Text = "لا توجد أصناف غير محذوفة في هذا التصنيف."
             Exit Sub
@@ -653,7 +653,7 @@ Public Class FrmItemShortcutManager
                        " صنفًا من التصنيف [" & category.DisplayPath & "]. هل تريد المتابعة؟") Then Exit Sub
 
         Dim userNo = MedicalClinicalSql.UserNo()
-        Await RunWriteAsync(Sub() VelratoItemShortcutService.AddItems(connectionString, pageID, itemIDs, userNo),
+        Await RunWriteAsync(Sub() SilaItemShortcutService.AddItems(connectionString, pageID, itemIDs, userNo),
                             "أُضيفت أصناف التصنيف إلى الصفحة.")
     End Sub
 
@@ -684,7 +684,7 @@ Public Class FrmItemShortcutManager
         Dim pageResult As VelratoItemShortcutCategoryPagesResult = Nothing
         Await RunWriteAsync(
             Function()
-                pageResult = VelratoItemShortcutService.CreatePagesFromCategories(
+                pageResult = SilaItemShortcutService.CreatePagesFromCategories(
                     connectionString, sheetId, categoryIDs, userNo)
                 Return $"الصفحات الجديدة: {pageResult.CreatedPages}، الأصناف المضافة: {pageResult.AddedItems}." &
                        If(pageResult.EmptyCategories.Count > 0, $" فئات بلا أصناف: {pageResult.EmptyCategories.Count}.", "")
@@ -692,7 +692,7 @@ Public Class FrmItemShortcutManager
             Async Function()
                 Dim itemCount = Await Task.Run(
                     Function()
-                        Return VelratoItemShortcutService.CountCategoryPageItems(connectionString, categoryIDs)
+                        Return SilaItemShortcutService.CountCategoryPageItems(connectionString, categoryIDs)
                     End Function)
                 ' The form may have closed while the items were being counted; returning False
                 ' skips the write.
@@ -716,7 +716,7 @@ Public Class FrmItemShortcutManager
         Dim connectionString = MedicalClinicalSql.ConnectionString
         Dim userNo = MedicalClinicalSql.UserNo()
         ' Nothing as the source refers to the company set.
-        Await RunWriteAsync(Sub() VelratoItemShortcutService.CopySet(connectionString, Nothing, sheetId, userNo),
+        Await RunWriteAsync(Sub() SilaItemShortcutService.CopySet(connectionString, Nothing, sheetId, userNo),
                             "نُسخت مجموعة الشركة إلى الدفتر.")
     End Sub
 
@@ -726,7 +726,7 @@ Public Class FrmItemShortcutManager
            Not Confirm("هل تريد حذف مجموعة هذا الدفتر كاملة؟ سيعود الدفتر إلى مجموعة الشركة.") Then Exit Sub
         Dim connectionString = MedicalClinicalSql.ConnectionString
         Dim userNo = MedicalClinicalSql.UserNo()
-        Await RunWriteAsync(Sub() VelratoItemShortcutService.DeleteSet(connectionString, sheetId, userNo),
+        Await RunWriteAsync(Sub() SilaItemShortcutService.DeleteSet(connectionString, sheetId, userNo),
                             "حُذفت مجموعة الدفتر.")
     End Sub
 

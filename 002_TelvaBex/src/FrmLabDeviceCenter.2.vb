@@ -433,7 +433,7 @@ Partial Public Class FrmLabDeviceCenter
             "لم تُعرف عائلة الجهاز من الموديل؛ الربط يدوي. اكتب الموديل الصحيح (مثل BC-20 أو BS-240Pro أو CL-900i) أو اختر العائلة.")))
         ' The tint is applied only when an instrument is selected, otherwise the label is
         ' transparent.
-        FamilyLabel.Appearance.BackColor = If(selected, FrmLabWorklist.RowTint(SilaWorkspaceThemeHelper.PrimaryColor),
+        FamilyLabel.Appearance.BackColor = If(selected, FrmLabWorklist.RowTint(VelratoWorkspaceThemeHelper.PrimaryColor),
             Color.Transparent)
         FamilyLabel.Appearance.Options.UseBackColor = selected
         ' BC and unrecognised families pick a device template; BS and CL show the channel note

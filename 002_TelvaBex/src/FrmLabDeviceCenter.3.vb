@@ -153,7 +153,7 @@ Partial Public Class FrmLabDeviceCenter
 
     Private Sub UpdateLiveChip()
         Dim row = InstrumentRow()
-        Dim tone = SilaWorkspaceThemeHelper.DisabledTextColor
+        Dim tone = VelratoWorkspaceThemeHelper.DisabledTextColor
         Dim said As String
         Dim detail = ""
         If row Is Nothing Then
@@ -182,12 +182,12 @@ Partial Public Class FrmLabDeviceCenter
             ' other state, including an empty one, shows the warning colour.
             If state.StartsWith("يستمع", StringComparison.Ordinal) OrElse
                state.StartsWith("متصل بالجهاز", StringComparison.Ordinal) Then
-                tone = SilaWorkspaceThemeHelper.SuccessColor
+                tone = VelratoWorkspaceThemeHelper.SuccessColor
             ElseIf state.StartsWith("منفذ مكرر", StringComparison.Ordinal) OrElse
                    state.StartsWith("تعذر", StringComparison.Ordinal) Then
-                tone = SilaWorkspaceThemeHelper.DangerColor
+                tone = VelratoWorkspaceThemeHelper.DangerColor
             Else
-                tone = SilaWorkspaceThemeHelper.WarningColor
+                tone = VelratoWorkspaceThemeHelper.WarningColor
             End If
             detail = LabDeviceListener.YieldReason
         Else
@@ -200,18 +200,18 @@ Partial Public Class FrmLabDeviceCenter
                 ' falls to the warning colour.
                 Dim connected = item.State = "متصل بالجهاز"
                 said = item.State & " (" & item.DeviceAddress & ":" & item.Port.ToString(CultureInfo.InvariantCulture) & ")"
-                tone = If(connected, SilaWorkspaceThemeHelper.SuccessColor, SilaWorkspaceThemeHelper.WarningColor)
+                tone = If(connected, VelratoWorkspaceThemeHelper.SuccessColor, VelratoWorkspaceThemeHelper.WarningColor)
             ElseIf item.State = "يستمع" Then
                 If item.Connections > 0 Then
                     said = "الجهاز متصل على المنفذ " & item.Port.ToString(CultureInfo.InvariantCulture)
-                    tone = SilaWorkspaceThemeHelper.SuccessColor
+                    tone = VelratoWorkspaceThemeHelper.SuccessColor
                 Else
                     said = "يستمع على المنفذ " & item.Port.ToString(CultureInfo.InvariantCulture) & " — بانتظار الجهاز"
-                    tone = SilaWorkspaceThemeHelper.WarningColor
+                    tone = VelratoWorkspaceThemeHelper.WarningColor
                 End If
             Else
                 said = item.State & " (منفذ " & item.Port.ToString(CultureInfo.InvariantCulture) & ")"
-                tone = SilaWorkspaceThemeHelper.DangerColor
+                tone = VelratoWorkspaceThemeHelper.DangerColor
             End If
             ' With no listener entry, the detail stays empty and no time is added.
             If item IsNot Nothing Then

@@ -64,15 +64,15 @@ Partial Public Class FrmLabDeviceCenter
 			Select Case Convert.ToString(CodeView.GetRowCellValue(e.RowHandle, ColMapState),
 				System.Globalization.CultureInfo.CurrentCulture)
 				Case "مربوط"
-					tint = SilaWorkspaceThemeHelper.SuccessColor
+					tint = VelratoWorkspaceThemeHelper.SuccessColor
 				' "غير محفوظ" never comes from MapStateOf; it is set on new rows and after a field
 				' change. Any unlisted text, including "معطّل", gets the disabled tint.
 				Case "غير مربوط", "راجع المعامل", "راجع الوحدة", "غير محفوظ"
-					tint = SilaWorkspaceThemeHelper.WarningColor
+					tint = VelratoWorkspaceThemeHelper.WarningColor
 				Case "قالب قديم", "وحدة مختلفة"
-					tint = SilaWorkspaceThemeHelper.DangerColor
+					tint = VelratoWorkspaceThemeHelper.DangerColor
 				Case Else
-					tint = SilaWorkspaceThemeHelper.DisabledTextColor
+					tint = VelratoWorkspaceThemeHelper.DisabledTextColor
 			End Select
 			e.Appearance.BackColor = FrmLabWorklist.RowTint(tint)
 			e.Appearance.Options.UseBackColor = True

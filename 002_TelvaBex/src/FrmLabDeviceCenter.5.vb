@@ -52,12 +52,12 @@ Partial Public Class FrmLabDeviceCenter
     End Sub
 
     Private Sub SetStatus(ByVal message As String, ByVal isError As Boolean)
-        VelratoLabChrome.SetGuidance(StatusLabel, message, If(isError, LabGuidanceKind.Danger, LabGuidanceKind.Information))
+        SilaLabChrome.SetGuidance(StatusLabel, message, If(isError, LabGuidanceKind.Danger, LabGuidanceKind.Information))
         StatusLabel.ToolTip = message
     End Sub
 
     Private Function LayoutKey() As String
-        Return If(String.IsNullOrWhiteSpace(ConnectionString), "", VelratoLabRequestViewPreferences.CreateKey(ConnectionString, CurrentUser) & "|inbox-split")
+        Return If(String.IsNullOrWhiteSpace(ConnectionString), "", SilaLabRequestViewPreferences.CreateKey(ConnectionString, CurrentUser) & "|inbox-split")
     End Function
 
     ' Capture the saved split and apply it now if the inbox is the visible

@@ -18,37 +18,37 @@ Partial Class FrmLabDeviceGuide
         ' 
         ' HeaderLabel
         ' 
-        VelratoLabChrome.ConfigureHeader(HeaderLabel, "HeaderLabel", "دليل ضبط الجهاز")
+        SilaLabChrome.ConfigureHeader(HeaderLabel, "HeaderLabel", "دليل ضبط الجهاز")
         ' 
         ' DescriptionLabel
         ' 
-        VelratoLabChrome.ConfigureDescription(DescriptionLabel, "DescriptionLabel", "اضبط هذه الخانات على شاشة الجهاز نفسه، ثم ارجع إلى «ربط أجهزة التحاليل» واحفظ الاتصال وافحص المنفذ.")
+        SilaLabChrome.ConfigureDescription(DescriptionLabel, "DescriptionLabel", "اضبط هذه الخانات على شاشة الجهاز نفسه، ثم ارجع إلى «ربط أجهزة التحاليل» واحفظ الاتصال وافحص المنفذ.")
         ' 
         ' Body
         ' 
-        VelratoLabChrome.ConfigureBody(Body, "Body")
+        SilaLabChrome.ConfigureBody(Body, "Body")
         ' 
         ' GuideMemo
         ' 
-        VelratoLabChrome.ConfigureReadOnlyMemo(GuideMemo, "GuideMemo", 10F)
+        SilaLabChrome.ConfigureReadOnlyMemo(GuideMemo, "GuideMemo", 10F)
         Body.Controls.Add(GuideMemo)
         ' 
         ' Commands
         ' 
-        VelratoLabChrome.ConfigureRail(Commands, "Commands", DockStyle.Bottom)
+        SilaLabChrome.ConfigureRail(Commands, "Commands", DockStyle.Bottom)
         ' 
         ' BtnCopy
         ' 
-        VelratoLabChrome.ConfigureCommand(BtnCopy, "BtnCopy", "نسخ النص", "نسخ الخطوات كلها لإرسالها أو طباعتها", "CopySvg", resources, 110)
+        SilaLabChrome.ConfigureCommand(BtnCopy, "BtnCopy", "نسخ النص", "نسخ الخطوات كلها لإرسالها أو طباعتها", "CopySvg", resources, 110)
         Commands.Controls.AddRange(New Control() {BtnCopy})
         ' 
         ' StatusLabel
         ' 
-        VelratoLabChrome.ConfigureStatus(StatusLabel, "StatusLabel", "الخطوات حسب عائلة الجهاز المختار وموديله.")
+        SilaLabChrome.ConfigureStatus(StatusLabel, "StatusLabel", "الخطوات حسب عائلة الجهاز المختار وموديله.")
         ' 
         ' FrmLabDeviceGuide
         ' 
-        VelratoLabChrome.ApplyFormIdentity(Me, "FrmLabDeviceGuide", "المختبر | دليل ضبط الجهاز", New Size(760, 600), New Size(560, 420))
+        SilaLabChrome.ApplyFormIdentity(Me, "FrmLabDeviceGuide", "المختبر | دليل ضبط الجهاز", New Size(760, 600), New Size(560, 420))
         Controls.Add(Body)
         Controls.Add(StatusLabel)
         Controls.Add(Commands)

@@ -23,9 +23,9 @@ Public Class FrmLabDeviceGuide
         If Not String.IsNullOrEmpty(GuideMemo.Text) Then
             Try
                 Clipboard.SetText(GuideMemo.Text)
-                VelratoLabChrome.SetGuidance(StatusLabel, "نُسخ النص؛ الصقه في رسالة لفني الجهاز أو اطبعه.", LabGuidanceKind.Success)
+                SilaLabChrome.SetGuidance(StatusLabel, "نُسخ النص؛ الصقه في رسالة لفني الجهاز أو اطبعه.", LabGuidanceKind.Success)
             Catch ex As Exception
-                VelratoLabChrome.SetGuidance(StatusLabel, "تعذر النسخ: " & ex.Message, LabGuidanceKind.Danger)
+                SilaLabChrome.SetGuidance(StatusLabel, "تعذر النسخ: " & ex.Message, LabGuidanceKind.Danger)
             End Try
         End If
     End Sub

@@ -244,8 +244,8 @@ Public Class FrmLabDeviceInbox
                 ' Pending rows get the warning tint and every other status gets the danger tint,
                 ' matching the counts in ShowSummary.
                 Dim tint As Color = If(Convert.ToString(result("Status"), System.Globalization.CultureInfo.InvariantCulture) = "Pending",
-                                       SilaWorkspaceThemeHelper.WarningColor,
-                                       SilaWorkspaceThemeHelper.DangerColor)
+                                       VelratoWorkspaceThemeHelper.WarningColor,
+                                       VelratoWorkspaceThemeHelper.DangerColor)
                 e.Appearance.BackColor = FrmLabWorklist.RowTint(tint)
                 e.Appearance.Options.UseBackColor = True
             End If

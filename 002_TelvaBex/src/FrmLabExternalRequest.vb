@@ -63,8 +63,8 @@ Private ReadOnly Property CurrentUser() As Long
 End Property
 
 Private Sub LabToLabLoad(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
-    SilaWorkspaceThemeHelper.ApplySemanticBackground(CaseEditor,
-        SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor, SilaWorkspaceThemeHelper.SuccessColor, 0.18F))
+    VelratoWorkspaceThemeHelper.ApplySemanticBackground(CaseEditor,
+        VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, VelratoWorkspaceThemeHelper.SuccessColor, 0.18F))
     ' The default range covers the last 7 days plus today. These values are set before
     ' filtersReady, so they start no search.
     FilterFromEditor.EditValue = Date.Today.AddDays(-7)
@@ -243,7 +243,7 @@ End Function
 Private Sub QuickPopupFilter(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.PopupFilterEventArgs) Handles QuickLookup.PopupFilter
     If Not String.IsNullOrWhiteSpace(e.SearchText) Then
         e.SuppressSearchCriteria = True
-        e.Criteria = SilaQuickEntry.PopupCriteria(e.SearchText)
+        e.Criteria = VelratoQuickEntry.PopupCriteria(e.SearchText)
     End If
 End Sub
 
@@ -257,7 +257,7 @@ Private Sub QuickClosed(ByVal sender As Object, ByVal e As DevExpress.XtraEditor
 End Sub
 
 Private Sub QuickKey(ByVal sender As Object, ByVal e As KeyEventArgs) Handles QuickLookup.KeyDown
-    SilaQuickEntry.HandleSuggestEnter(
+    VelratoQuickEntry.HandleSuggestEnter(
         QuickLookup, e, AddressOf AddTestFromEditor, AddressOf QuickWithoutPick, AddressOf OpenTestList)
 End Sub
 
@@ -533,7 +533,7 @@ Private Function BuildDraft() As LabExternalRequestService.Draft
 End Function
 
 Private Sub SaveCase(ByVal followUp As AfterSave)
-    Dim operation As SilaOperationEvidence = SilaOperationEvidence.BeginOperation(GetType(FrmLabExternalRequest))
+    Dim operation As VelratoOperationEvidence = VelratoOperationEvidence.BeginOperation(GetType(FrmLabExternalRequest))
     Try
         ' A case that already reached the database is never registered again from this form. The
         ' guard is cleared only by ResetForNextCase, which runs after a successful save that is
@@ -940,7 +940,7 @@ End Function
 #Region "Closing"
 
 Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
-    If keyData = Keys.Escape AndAlso SilaEscClose.ShouldClose(Me) Then
+    If keyData = Keys.Escape AndAlso VelratoEscClose.ShouldClose(Me) Then
         ' Esc closes the window, but an unsaved entry asks for one more Esc before it is
         ' thrown away. A saved case never asks; the choice re-arms on any edit.
         If NewCasePanel.Visible AndAlso HasUnsavedEntry() AndAlso Not escapeArmed Then

@@ -38,19 +38,19 @@ Partial Class FrmLabExternalSettings
         '
         'HeaderLabel
         '
-        Call VelratoLabChrome.ConfigureHeader(Me.HeaderLabel, "HeaderLabel", "إعدادات Lab to Lab")
+        Call SilaLabChrome.ConfigureHeader(Me.HeaderLabel, "HeaderLabel", "إعدادات Lab to Lab")
         '
         'DescriptionLabel
         '
-        Call VelratoLabChrome.ConfigureDescription(Me.DescriptionLabel, "DescriptionLabel", "تفوتر حالات Lab to Lab وقيمتها المالية؛ لا فاتورة خدمة ولا سعر في هذا الإصدار.")
+        Call SilaLabChrome.ConfigureDescription(Me.DescriptionLabel, "DescriptionLabel", "تفوتر حالات Lab to Lab وقيمتها المالية؛ لا فاتورة خدمة ولا سعر في هذا الإصدار.")
         '
         'Body
         '
-        Call VelratoLabChrome.ConfigureBody(Me.Body, "Body")
+        Call SilaLabChrome.ConfigureBody(Me.Body, "Body")
         '
         'SettingsGroup
         '
-        Call VelratoLabChrome.ConfigureGroup(Me.SettingsGroup, "SettingsGroup", "المالية")
+        Call SilaLabChrome.ConfigureGroup(Me.SettingsGroup, "SettingsGroup", "المالية")
         Me.SettingsGroup.Dock = System.Windows.Forms.DockStyle.Fill
         '
         'Editors
@@ -81,11 +81,11 @@ Partial Class FrmLabExternalSettings
         '
         'PriceLabel
         '
-        Call VelratoLabChrome.ConfigureLabel(priceCaption, "PriceLabel", "مصدر السعر:")
+        Call SilaLabChrome.ConfigureLabel(priceCaption, "PriceLabel", "مصدر السعر:")
         '
         'PriceEditor
         '
-        Call VelratoLabChrome.ConfigureEditor(Me.PriceEditor, "PriceEditor", "")
+        Call SilaLabChrome.ConfigureEditor(Me.PriceEditor, "PriceEditor", "")
         Me.PriceEditor.Properties.Buttons.Clear()
         Me.PriceEditor.Properties.Buttons.Add(New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Combo))
         Me.PriceEditor.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
@@ -107,20 +107,20 @@ Partial Class FrmLabExternalSettings
         '
         'Commands
         '
-        Call VelratoLabChrome.ConfigureRail(Me.Commands, "Commands", System.Windows.Forms.DockStyle.Bottom)
+        Call SilaLabChrome.ConfigureRail(Me.Commands, "Commands", System.Windows.Forms.DockStyle.Bottom)
         '
         'BtnSave
         '
-        Call VelratoLabChrome.ConfigureCommand(Me.BtnSave, "BtnSave", "حفظ", "حفظ إعدادات Lab to Lab للشركة", "SaveSvg", resources, 100)
+        Call SilaLabChrome.ConfigureCommand(Me.BtnSave, "BtnSave", "حفظ", "حفظ إعدادات Lab to Lab للشركة", "SaveSvg", resources, 100)
         Me.Commands.Controls.AddRange(New System.Windows.Forms.Control() {Me.BtnSave})
         '
         'HintLabel
         '
-        Call VelratoLabChrome.ConfigureStatus(Me.HintLabel, "HintLabel", "")
+        Call SilaLabChrome.ConfigureStatus(Me.HintLabel, "HintLabel", "")
         '
         'FrmLabExternalSettings
         '
-        Call VelratoLabChrome.ApplyFormIdentity(Me, "FrmLabExternalSettings", "المختبر | إعدادات Lab to Lab", New System.Drawing.Size(700, 330), System.Drawing.Size.Empty)
+        Call SilaLabChrome.ApplyFormIdentity(Me, "FrmLabExternalSettings", "المختبر | إعدادات Lab to Lab", New System.Drawing.Size(700, 330), System.Drawing.Size.Empty)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.MaximizeBox = False
         Me.MinimizeBox = False

@@ -30,7 +30,7 @@ Public Class FrmLabExternalSettings
     End Sub
 
     Private Sub UpdateHint()
-        VelratoLabChrome.SetGuidance(
+        SilaLabChrome.SetGuidance(
             Me.HintLabel,
             If(Not Me.JournalEditor.Checked, "لا يُرحَّل أي قيد لحالات Lab to Lab (الوضع الافتراضي).", If(Me.PriceEditor.SelectedIndex <= 0, "القيد مفعّل بلا مصدر سعر: لن يُرحَّل قيد حتى يُختار «الأول» أو «الثاني».", "عند تسجيل كل حالة Lab to Lab يُرحَّل قيد: مدين حساب المصدر ودائن حساب قسم المختبر، بإجمالي أسعار تحاليلها.")),
             If(Me.JournalEditor.Checked AndAlso Me.PriceEditor.SelectedIndex <= 0, LabGuidanceKind.Warning, LabGuidanceKind.Info))
@@ -52,7 +52,7 @@ Public Class FrmLabExternalSettings
             Me.Close()
 
         Catch ex As Exception
-            VelratoLabChrome.SetGuidance(Me.HintLabel, ex.Message, LabGuidanceKind.Danger)
+            SilaLabChrome.SetGuidance(Me.HintLabel, ex.Message, LabGuidanceKind.Danger)
             FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabExternalSettings.SaveSettings", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub

@@ -101,7 +101,7 @@ Public Class FrmLabMahlol
             BtnNew_Click(Nothing, Nothing)
         ElseIf e.KeyCode = Keys.F2 Then
             BtnPrint_Click(Nothing, Nothing)
-        ElseIf e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        ElseIf e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Close()
         End If

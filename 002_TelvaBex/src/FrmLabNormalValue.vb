@@ -113,13 +113,13 @@ Public Class FrmLabNormalValue
     End Sub
     Private Sub BtnPrint_Click(sender As Object, e As EventArgs) Handles BtnPrint.Click
         Dim ReportFrameInfo1 As New VelratoReportFrameInfo With {
-            .Title = VelratoGridPrint.TitleFromCaption(Me.Text),
+            .Title = SilaGridPrint.TitleFromCaption(Me.Text),
             .PrintedBy = System.Convert.ToString(UserCaption),
             .PrintedAt = Now}
         ' A filter line is printed only when both the number and the name are present.
         If OBJ.ToDec(EiadaTypeNo.Text) <> 0 AndAlso EiadaTypeName.Text.Trim.Length > 0 Then ReportFrameInfo1.FilterLines.Add("نوع القسم: " & EiadaTypeName.Text.Trim)
         If OBJ.ToDec(EiadaNo.Text) <> 0 AndAlso EiadaName.Text.Trim.Length > 0 Then ReportFrameInfo1.FilterLines.Add("القسم: " & EiadaName.Text.Trim)
-        VelratoGridPrint.ShowPreview(Me.GridView1.GridControl, ReportFrameInfo1)
+        SilaGridPrint.ShowPreview(Me.GridView1.GridControl, ReportFrameInfo1)
         SetUserHistory(0, 0, "طباعة تقرير", "طباعة [ " & Me.Text & " ]  عند الساعة: " & Now & " ")
     End Sub
     Private Sub btn_add_item_Click(sender As Object, e As EventArgs) Handles btn_add_item.Click

@@ -27,28 +27,28 @@ Partial Class FrmLabReferenceReview
         Commands.SuspendLayout()
         SuspendLayout()
 
-        VelratoLabChrome.ConfigureHeader(HeaderLabel, "HeaderLabel", "مراجعة مقترحات الوحدات والمجالات")
-        VelratoLabChrome.ConfigureDescription(DescriptionLabel, "DescriptionLabel", "الاقتراحات للمراجعة المحلية ولا تظهر في نتيجة المريض قبل اعتمادها؛ لا تختر حقلًا ذا وحدة مختلفة أو مجال موجود.")
+        SilaLabChrome.ConfigureHeader(HeaderLabel, "HeaderLabel", "مراجعة مقترحات الوحدات والمجالات")
+        SilaLabChrome.ConfigureDescription(DescriptionLabel, "DescriptionLabel", "الاقتراحات للمراجعة المحلية ولا تظهر في نتيجة المريض قبل اعتمادها؛ لا تختر حقلًا ذا وحدة مختلفة أو مجال موجود.")
 
-        VelratoLabChrome.ConfigureBody(Body, "Body")
+        SilaLabChrome.ConfigureBody(Body, "Body")
 
-        VelratoLabChrome.ConfigureGrid(Grid, View, "Grid", "View", True)
-        VelratoLabChrome.ConfigureFind(View, "ابحث باسم التحليل أو الرمز أو الحالة أو المصدر...", "FieldLabel;FieldKey;Status;SourceUrl")
+        SilaLabChrome.ConfigureGrid(Grid, View, "Grid", "View", True)
+        SilaLabChrome.ConfigureFind(View, "ابحث باسم التحليل أو الرمز أو الحالة أو المصدر...", "FieldLabel;FieldKey;Status;SourceUrl")
         View.OptionsBehavior.Editable = True
         View.RowHeight = 30
         Grid.RightToLeft = RightToLeft.No
-        For Each column In {VelratoLabChrome.AddColumn(View, "SourceUrl", "المصدر", 270, 120, True), VelratoLabChrome.AddColumn(View, "Status", "الحالة", 185, 120, True), VelratoLabChrome.AddColumn(View, "Applicability", "الانطباق", 255, 140, True), VelratoLabChrome.AddColumn(View, "ProposedReference", "مرجع بالغين 18+", 140, 110, True), VelratoLabChrome.AddColumn(View, "ReferenceCount", "مراجع موجودة", 105, 80, True), VelratoLabChrome.AddColumn(View, "ProposedUnit", "الوحدة المقترحة", 110, 90, True), VelratoLabChrome.AddColumn(View, "CurrentUnit", "الوحدة الحالية", 95, 80, True), VelratoLabChrome.AddColumn(View, "FieldLabel", "التحليل", 190, 140, True), VelratoLabChrome.AddColumn(View, "Selected", "اعتماد", 65, 60, True)}
+        For Each column In {SilaLabChrome.AddColumn(View, "SourceUrl", "المصدر", 270, 120, True), SilaLabChrome.AddColumn(View, "Status", "الحالة", 185, 120, True), SilaLabChrome.AddColumn(View, "Applicability", "الانطباق", 255, 140, True), SilaLabChrome.AddColumn(View, "ProposedReference", "مرجع بالغين 18+", 140, 110, True), SilaLabChrome.AddColumn(View, "ReferenceCount", "مراجع موجودة", 105, 80, True), SilaLabChrome.AddColumn(View, "ProposedUnit", "الوحدة المقترحة", 110, 90, True), SilaLabChrome.AddColumn(View, "CurrentUnit", "الوحدة الحالية", 95, 80, True), SilaLabChrome.AddColumn(View, "FieldLabel", "التحليل", 190, 140, True), SilaLabChrome.AddColumn(View, "Selected", "اعتماد", 65, 60, True)}
             column.OptionsColumn.AllowEdit = column.FieldName = "Selected"
         Next
         Body.Controls.Add(Grid)
 
-        VelratoLabChrome.ConfigureRail(Commands, "Commands", DockStyle.Bottom)
-        VelratoLabChrome.ConfigureCommand(BtnApprove, "BtnApprove", "اعتماد المحدد", "اعتماد الوحدات والمجالات المقترحة المحددة فقط", "ApproveSvg", resources, 140)
+        SilaLabChrome.ConfigureRail(Commands, "Commands", DockStyle.Bottom)
+        SilaLabChrome.ConfigureCommand(BtnApprove, "BtnApprove", "اعتماد المحدد", "اعتماد الوحدات والمجالات المقترحة المحددة فقط", "ApproveSvg", resources, 140)
         Commands.Controls.AddRange(New Control() {BtnApprove})
 
-        VelratoLabChrome.ConfigureStatus(StatusLabel, "StatusLabel", "حدد الحقول التي راجعت وحداتها ومجالاتها ثم «اعتماد المحدد».")
+        SilaLabChrome.ConfigureStatus(StatusLabel, "StatusLabel", "حدد الحقول التي راجعت وحداتها ومجالاتها ثم «اعتماد المحدد».")
 
-        VelratoLabChrome.ApplyFormIdentity(Me, "FrmLabReferenceReview", "المختبر | مراجعة المقترحات", New Size(1180, 620), New Size(900, 460))
+        SilaLabChrome.ApplyFormIdentity(Me, "FrmLabReferenceReview", "المختبر | مراجعة المقترحات", New Size(1180, 620), New Size(900, 460))
         Controls.Add(Body)
         Controls.Add(StatusLabel)
         Controls.Add(Commands)

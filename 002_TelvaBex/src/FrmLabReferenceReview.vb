@@ -22,11 +22,11 @@ Partial Public Class FrmLabReferenceReview
             ' The ready count uses the same status text that ApproveClicked checks; both must
             ' change together.
             Dim ready = suggestions.AsEnumerable().Count(Function(row) Convert.ToString(row("Status"), Globalization.CultureInfo.CurrentCulture) = "جاهز للمراجعة")
-            VelratoLabChrome.SetGuidance(StatusLabel, "مقترحات قابلة للمراجعة: " & ready.ToString(Globalization.CultureInfo.CurrentCulture) & "/" & suggestions.Rows.Count.ToString(Globalization.CultureInfo.CurrentCulture) & ". راجع الجهاز والطريقة والسكان؛ المراجع الرقمية للبالغين فقط، وPT/INR لغير مستخدمي مضادات التخثر. لا تُعدل النتائج السابقة.", LabGuidanceKind.Normal)
+            SilaLabChrome.SetGuidance(StatusLabel, "مقترحات قابلة للمراجعة: " & ready.ToString(Globalization.CultureInfo.CurrentCulture) & "/" & suggestions.Rows.Count.ToString(Globalization.CultureInfo.CurrentCulture) & ". راجع الجهاز والطريقة والسكان؛ المراجع الرقمية للبالغين فقط، وPT/INR لغير مستخدمي مضادات التخثر. لا تُعدل النتائج السابقة.", LabGuidanceKind.Normal)
         Catch ex As Exception
             Grid.DataSource = Nothing
             BtnApprove.Enabled = False
-            VelratoLabChrome.SetGuidance(StatusLabel, "تعذر تحميل المقترحات: " & ex.Message, LabGuidanceKind.Danger)
+            SilaLabChrome.SetGuidance(StatusLabel, "تعذر تحميل المقترحات: " & ex.Message, LabGuidanceKind.Danger)
         End Try
     End Sub
 
@@ -55,9 +55,9 @@ Partial Public Class FrmLabReferenceReview
             ' The refresh rewrites StatusLabel, so the success message has to be set after it or
             ' it would be overwritten.
             RefreshSuggestions()
-            VelratoLabChrome.SetGuidance(StatusLabel, "اعتمدت " & approved.ToString(Globalization.CultureInfo.CurrentCulture) & " حقول. النتائج القديمة لم تتغير.", LabGuidanceKind.Success)
+            SilaLabChrome.SetGuidance(StatusLabel, "اعتمدت " & approved.ToString(Globalization.CultureInfo.CurrentCulture) & " حقول. النتائج القديمة لم تتغير.", LabGuidanceKind.Success)
         Catch ex As Exception
-            VelratoLabChrome.SetGuidance(StatusLabel, "لم يعتمد أي حقل: " & ex.Message, LabGuidanceKind.Danger)
+            SilaLabChrome.SetGuidance(StatusLabel, "لم يعتمد أي حقل: " & ex.Message, LabGuidanceKind.Danger)
             FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabReferenceReview.ApproveClicked", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub

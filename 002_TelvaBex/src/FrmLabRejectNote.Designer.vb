@@ -41,15 +41,15 @@ Partial Class FrmLabRejectNote
         '
         'HeaderLabel
         '
-        VelratoLabChrome.ConfigureHeader(Me.HeaderLabel, "HeaderLabel", "رفض العينة")
+        SilaLabChrome.ConfigureHeader(Me.HeaderLabel, "HeaderLabel", "رفض العينة")
         '
         'DescriptionLabel
         '
-        VelratoLabChrome.ConfigureDescription(Me.DescriptionLabel, "DescriptionLabel", "اكتب ملاحظة عن سبب الرفض. يراها المختبر فقط.")
+        SilaLabChrome.ConfigureDescription(Me.DescriptionLabel, "DescriptionLabel", "اكتب ملاحظة عن سبب الرفض. يراها المختبر فقط.")
         '
         'Body
         '
-        VelratoLabChrome.ConfigureBody(Me.Body, "Body")
+        SilaLabChrome.ConfigureBody(Me.Body, "Body")
         '
         'NoteEditor
         '
@@ -64,24 +64,24 @@ Partial Class FrmLabRejectNote
         '
         'Commands
         '
-        VelratoLabChrome.ConfigureRail(Me.Commands, "Commands", System.Windows.Forms.DockStyle.Bottom)
+        SilaLabChrome.ConfigureRail(Me.Commands, "Commands", System.Windows.Forms.DockStyle.Bottom)
         '
         'BtnReject
         '
-        VelratoLabChrome.ConfigureCommand(Me.BtnReject, "BtnReject", "رفض العينة", "رفض العينة وحفظ الملاحظة (Ctrl+Enter)", "RejectSvg", resources, 124)
+        SilaLabChrome.ConfigureCommand(Me.BtnReject, "BtnReject", "رفض العينة", "رفض العينة وحفظ الملاحظة (Ctrl+Enter)", "RejectSvg", resources, 124)
         '
         'BtnCancel
         '
-        VelratoLabChrome.ConfigureCommand(Me.BtnCancel, "BtnCancel", "إلغاء", "إغلاق بلا رفض (Esc)", "CloseSvg", resources, 124)
+        SilaLabChrome.ConfigureCommand(Me.BtnCancel, "BtnCancel", "إلغاء", "إغلاق بلا رفض (Esc)", "CloseSvg", resources, 124)
         Me.Commands.Controls.AddRange(New System.Windows.Forms.Control() {Me.BtnReject, Me.BtnCancel})
         '
         'StatusLabel
         '
-        VelratoLabChrome.ConfigureStatus(Me.StatusLabel, "StatusLabel", "الملاحظة مطلوبة لإتمام الرفض.")
+        SilaLabChrome.ConfigureStatus(Me.StatusLabel, "StatusLabel", "الملاحظة مطلوبة لإتمام الرفض.")
         '
         'FrmLabRejectNote
         '
-        VelratoLabChrome.ApplyFormIdentity(Me, "FrmLabRejectNote", "المختبر | رفض العينة", New System.Drawing.Size(520, 250), System.Drawing.Size.Empty)
+        SilaLabChrome.ApplyFormIdentity(Me, "FrmLabRejectNote", "المختبر | رفض العينة", New System.Drawing.Size(520, 250), System.Drawing.Size.Empty)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.MaximizeBox = False
         Me.MinimizeBox = False

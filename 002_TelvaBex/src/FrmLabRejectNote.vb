@@ -43,7 +43,7 @@ Public Class FrmLabRejectNote
         ' trimmed.
         Dim value = If(NoteEditor.Text, String.Empty).Trim
         If value.Length = 0 Then
-            VelratoLabChrome.SetGuidance(StatusLabel,
+            SilaLabChrome.SetGuidance(StatusLabel,
                                       "اكتب ملاحظة الرفض أولًا.",
                                       LabGuidanceKind.Warning)
             NoteEditor.Select()

@@ -110,9 +110,9 @@ Partial Public Class FrmLabRequestEditor
             ' Saved-result values or device notes need the user's attention, so they show as a
             ' warning. Plain drafts show as success.
             If savedRowDevice OrElse deviceNotes.Count > 0 Then
-                VelratoLabChrome.SetGuidance(StatusLabel, StatusLabel.Text, LabGuidanceKind.Warning)
+                SilaLabChrome.SetGuidance(StatusLabel, StatusLabel.Text, LabGuidanceKind.Warning)
             Else
-                VelratoLabChrome.SetGuidance(StatusLabel, StatusLabel.Text, LabGuidanceKind.Success)
+                SilaLabChrome.SetGuidance(StatusLabel, StatusLabel.Text, LabGuidanceKind.Success)
             End If
         End If
         ' Focus goes to the first editable result cell.
@@ -374,7 +374,7 @@ Partial Public Class FrmLabRequestEditor
                     OrElse CType(GroupedView, ColumnView).FocusedColumn Is GColExpected Then
                 Dim activeEditor As BaseEdit = CType(GroupedView, ColumnView).ActiveEditor
                 If activeEditor IsNot Nothing Then
-                    VelratoLabChrome.ApplyMixedTextEditor(activeEditor, GroupedCellText(row, CType(GroupedView, ColumnView).FocusedColumn))
+                    SilaLabChrome.ApplyMixedTextEditor(activeEditor, GroupedCellText(row, CType(GroupedView, ColumnView).FocusedColumn))
                 End If
             End If
             If combo Is Nothing Then Return
@@ -406,7 +406,7 @@ Partial Public Class FrmLabRequestEditor
         Dim row As DataRow = CType(GroupedView, ColumnView).GetDataRow(e.RowHandle)
         If row Is Nothing Then Return
         If e.Column Is GColResult OrElse e.Column Is GColUnit OrElse e.Column Is GColExpected Then
-            VelratoLabChrome.ApplyMixedTextCell(e.Appearance, GroupedCellText(row, e.Column))
+            SilaLabChrome.ApplyMixedTextCell(e.Appearance, GroupedCellText(row, e.Column))
         End If
         ' Only a non-empty flag from the value and expected range highlights the cell.
         If e.Column Is GColResult _

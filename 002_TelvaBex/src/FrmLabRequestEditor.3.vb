@@ -171,7 +171,7 @@ Partial Public Class FrmLabRequestEditor
         ' The tint is blended at 35% on a dark theme and 18% on a light one.
         Dim tint As Color = StateColor(choice.State)
         ' State tints blended with the theme's window color, stronger on a dark theme.
-        VelratoLabChrome.ApplyStateRowStyle(TestView, e,
+        SilaLabChrome.ApplyStateRowStyle(TestView, e,
             VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, tint,
                 If(VelratoWorkspaceThemeHelper.IsDarkTheme, 0.35F, 0.18F)))
     End Sub
@@ -252,7 +252,7 @@ Partial Public Class FrmLabRequestEditor
         BtnApproveAll.ToolTip = If(revokeAllMode,
             "إلغاء مصادقة كل تحاليل الطلب؛ لن تُطبع حتى تُصادق من جديد",
             "مصادقة كل تحاليل الطلب المحفوظة باسمك؛ الطباعة للمصادق فقط")
-        BtnApproveAll.ImageOptions.SvgImage = VelratoLabChrome.LoadSvg(ViewModeIcons, If(revokeAllMode, "RevokeAllSvg", "ApproveAllSvg"))
+        BtnApproveAll.ImageOptions.SvgImage = SilaLabChrome.LoadSvg(ViewModeIcons, If(revokeAllMode, "RevokeAllSvg", "ApproveAllSvg"))
     End Sub
 
     ''' <summary> Shows why a test's approval was revoked, if it was </summary>
@@ -260,7 +260,7 @@ Partial Public Class FrmLabRequestEditor
         ' RevokeNote must not be Nothing. With no note, the current guidance text is left as it
         ' is.
         If choice IsNot Nothing AndAlso choice.RevokeNote.Length <> 0 Then
-            VelratoLabChrome.SetGuidance(StatusLabel, "«" & choice.DisplayName & "»: " & choice.RevokeNote, LabGuidanceKind.Warning)
+            SilaLabChrome.SetGuidance(StatusLabel, "«" & choice.DisplayName & "»: " & choice.RevokeNote, LabGuidanceKind.Warning)
         End If
     End Sub
 
@@ -358,7 +358,7 @@ Partial Public Class FrmLabRequestEditor
             lineTint = VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, stateTint,
                 If(VelratoWorkspaceThemeHelper.IsDarkTheme, 0.25F, 0.1F))
         End If
-        VelratoLabChrome.ApplyStateRowStyle(GroupedView, e, lineTint)
+        SilaLabChrome.ApplyStateRowStyle(GroupedView, e, lineTint)
     End Sub
 
 #End Region

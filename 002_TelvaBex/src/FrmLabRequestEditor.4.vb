@@ -460,7 +460,7 @@ Partial Public Class FrmLabRequestEditor
                     "أدخل النتيجة؛ التحاليل الأخرى تبقى في القائمة حتى تحفظ الطلب.")), False)
             ' SetStatus always styles the message as success, so the warning styling is applied
             ' again afterwards.
-            If statusOverride.Length > 0 AndAlso statusWarning Then VelratoLabChrome.SetGuidance(StatusLabel, StatusLabel.Text, LabGuidanceKind.Warning)
+            If statusOverride.Length > 0 AndAlso statusWarning Then SilaLabChrome.SetGuidance(StatusLabel, StatusLabel.Text, LabGuidanceKind.Warning)
         End If
     End Sub
 
@@ -484,7 +484,7 @@ Partial Public Class FrmLabRequestEditor
     End Function
 
     Private Sub SetStatus(message As String, isError As Boolean)
-        VelratoLabChrome.SetGuidance(StatusLabel, message, If(isError, LabGuidanceKind.Error, LabGuidanceKind.Success))
+        SilaLabChrome.SetGuidance(StatusLabel, message, If(isError, LabGuidanceKind.Error, LabGuidanceKind.Success))
     End Sub
 
     Private Function SaveRequest() As Long

@@ -99,8 +99,8 @@ Partial Public Class FrmLabRequestEditor
     Private Sub RequestShown(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Shown
         Try
             If RequestContext Is Nothing Then Throw New ArgumentException("اختر طلباً محفوظاً.")
-            groupedMode = VelratoLabRequestViewPreferences.ReadGrouped(
-                VelratoLabRequestViewPreferences.CreateKey(RequestContext.ConnectionString, CurrentUser))
+            groupedMode = SilaLabRequestViewPreferences.ReadGrouped(
+                SilaLabRequestViewPreferences.CreateKey(RequestContext.ConnectionString, CurrentUser))
             ' Suppresses ViewModeChanged, so setting Checked here neither rebuilds the view nor
             ' writes the stored preference back.
             changing = True
@@ -233,7 +233,7 @@ Partial Public Class FrmLabRequestEditor
         ' Text is empty in the narrow layout; AccessibleName keeps the caption so ArrangeCommands
         ' can restore it.
         If BtnDeviceInbox.Text.Length > 0 Then BtnDeviceInbox.Text = caption
-        If pendingValues > 0 Then VelratoLabChrome.SetGuidance(StatusLabel, StatusLabel.Text & " · قيم من الجهاز لم تصل: " & pendingValues.ToString(Globalization.CultureInfo.CurrentCulture) & " (افتح «وارد الجهاز»).", LabGuidanceKind.Warning)
+        If pendingValues > 0 Then SilaLabChrome.SetGuidance(StatusLabel, StatusLabel.Text & " · قيم من الجهاز لم تصل: " & pendingValues.ToString(Globalization.CultureInfo.CurrentCulture) & " (افتح «وارد الجهاز»).", LabGuidanceKind.Warning)
     End Sub
 
     Friend Sub ArrangeCommands() Handles MyBase.Resize
@@ -300,8 +300,8 @@ Partial Public Class FrmLabRequestEditor
             ShowGrouped(BtnViewMode.Checked)
             ' The preference is written only after the switch succeeds; if ShowGrouped throws, the
             ' old preference is kept.
-            VelratoLabRequestViewPreferences.WriteGrouped(
-                VelratoLabRequestViewPreferences.CreateKey(RequestContext.ConnectionString, CurrentUser),
+            SilaLabRequestViewPreferences.WriteGrouped(
+                SilaLabRequestViewPreferences.CreateKey(RequestContext.ConnectionString, CurrentUser),
                 BtnViewMode.Checked)
         Catch ex As Exception
             SetStatus("تعذر تبديل العرض: " & ex.Message, True)
@@ -314,7 +314,7 @@ Partial Public Class FrmLabRequestEditor
         BtnViewMode.AccessibleName = caption
         If BtnViewMode.Text.Length > 0 Then BtnViewMode.Text = caption
         BtnViewMode.ToolTip = If(grouped, "عرض كل تحاليل الطلب في جدول واحد؛ انقر لعرض تحليل واحد بالتفصيل", "عرض تحليل واحد بالتفصيل؛ انقر لعرض كل تحاليل الطلب في جدول واحد")
-        BtnViewMode.ImageOptions.SvgImage = VelratoLabChrome.LoadSvg(ViewModeIcons, If(grouped, "GroupedSvg", "DetailedSvg"))
+        BtnViewMode.ImageOptions.SvgImage = SilaLabChrome.LoadSvg(ViewModeIcons, If(grouped, "GroupedSvg", "DetailedSvg"))
     End Sub
 
     Friend Sub ShowGrouped(ByVal grouped As Boolean)

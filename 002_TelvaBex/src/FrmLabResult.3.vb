@@ -203,7 +203,7 @@ Partial Public Class FrmLabResult
                     End If
 
                     Using report As New RptMedicalClinicalRecord()
-                        SilaReportBranding.ApplyFooter(report)
+                        VelratoReportBranding.ApplyFooter(report)
                         report.ConfigureReport(reportTable, Convert.ToString(OBJ.GetValue("SELECT Titel FROM TblInfo", "Titel")), "Patient: " & loaded.SickName & " | MRN: " & loaded.SickNo.ToString, loaded.EiadaName & " | " & loaded.DocName & " | Order: " & loaded.FatoraID.ToString & " | Requested: " & loaded.RequestedDate.ToString("yyyy-MM-dd") & " | Status: " & loaded.Status, "Laboratory Result")
                         report.CreateDocument()
                         Using reportPrintTool As New ReportPrintTool(report, False)
@@ -254,12 +254,12 @@ Partial Public Class FrmLabResult
             Dim PrinterSetting As New PrinterSettings
             Dim PrinterName = PrinterSetting.PrinterName
             Dim Rpt As New Rpt_lab_result
-            SilaReportBranding.ApplyFooter(Rpt)
+            VelratoReportBranding.ApplyFooter(Rpt)
             Rpt.DataSource = DT
             Rpt.PrinterName = PrinterName
             Dim BirthDate As String = OBJ.GetValue("SELECT BirthDate FROM TblSick WHERE ISNULL(Del,0)<>1 AND SickNo=" & OBJ.ToDec(DT.Rows(0)("SickNo")), "BirthDate")
             Dim AgeMonths As String = OBJ.GetValue("SELECT AgeMonths FROM TblSick WHERE ISNULL(Del,0)<>1 AND SickNo=" & OBJ.ToDec(DT.Rows(0)("SickNo")), "AgeMonths")
-            Rpt.Parameters("age").Value = SilaPatientAge.PrintParameter(CDate(BirthDate), AgeMonths, Now.Date)
+            Rpt.Parameters("age").Value = VelratoPatientAge.PrintParameter(CDate(BirthDate), AgeMonths, Now.Date)
             Rpt.Parameters("UserName").Value = UserCaption
             Rpt.Parameters("name1").Value = OBJ.GetValue("SELECT Titel AS name1 FROM TblInfo", "name1")
             Rpt.Parameters("name2").Value = OBJ.GetValue("SELECT SubTitel AS name2 FROM TblInfo", "name2")

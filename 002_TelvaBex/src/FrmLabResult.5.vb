@@ -103,7 +103,7 @@ Partial Public Class FrmLabResult
         SilaGridPrint.PrepareRightToLeft(link)
         link.RightToLeftLayout = True
         ' The frame is built at click time, so the header matches the filters as they are now.
-        SilaReportFrame.Apply(link, BuildWaitListPrintFrame())
+        VelratoReportFrame.Apply(link, BuildWaitListPrintFrame())
 
         ps.ExportOptions.PrintPreview.DefaultFileName = "قائمة انتظار المعمل"
         SilaGridPrint.ShowInReportViewer(link, "قائمة انتظار المعمل")

@@ -407,7 +407,7 @@ Partial Class FrmLabResultEditor
         '
         'PreviousPanel
         '
-        VelratoLabChrome.ConfigureGroup(Me.PreviousPanel, "PreviousPanel", "التحاليل السابقة")
+        SilaLabChrome.ConfigureGroup(Me.PreviousPanel, "PreviousPanel", "التحاليل السابقة")
         Me.PreviousPanel.Dock = DockStyle.Bottom
         Me.PreviousPanel.Height = 150
         Me.PreviousPanel.Visible = False
@@ -475,14 +475,14 @@ Partial Class FrmLabResultEditor
         '
         'Commands
         '
-        VelratoLabChrome.ConfigureRail(Me.Commands, "Commands", DockStyle.Bottom)
-        VelratoLabChrome.ConfigureCommand(Me.BtnStartSpecimen, "BtnStartSpecimen", "تسجيل العينة وبدء النتيجة", "تسجيل العينة وبدء إدخال النتيجة", "SpecimenSvg", resources, 210)
-        VelratoLabChrome.ConfigureCommand(Me.BtnSaveDraft, "BtnSaveDraft", "حفظ", "حفظ النتيجة", "SaveSvg", resources, 92)
-        VelratoLabChrome.ConfigureCommand(Me.BtnPublish, "BtnPublish", "حفظ وطباعة", "حفظ النتيجة ثم معاينتها للطباعة", "SavePrintSvg", resources, 132)
-        VelratoLabChrome.ConfigureCommand(Me.BtnPreview, "BtnPreview", "معاينة التقرير", "معاينة تقرير النتيجة", "PreviewSvg", resources, 130)
-        VelratoLabChrome.ConfigureCommand(Me.BtnMoreActions, "BtnMoreActions", "إجراءات أخرى", "تصحيح نتيجة محفوظة أو عرض سجل النسخ", "MoreSvg", resources, 122)
-        VelratoLabChrome.ConfigureCommand(Me.BtnCorrect, "BtnCorrect", "تصحيح النتيجة", "تصحيح نتيجة محفوظة مع حفظ النسخة السابقة", "CorrectSvg", resources, 120)
-        VelratoLabChrome.ConfigureCommand(Me.BtnRevisions, "BtnRevisions", "سجل النسخ", "نسخ النتيجة السابقة", "OlderSvg", resources, 110)
+        SilaLabChrome.ConfigureRail(Me.Commands, "Commands", DockStyle.Bottom)
+        SilaLabChrome.ConfigureCommand(Me.BtnStartSpecimen, "BtnStartSpecimen", "تسجيل العينة وبدء النتيجة", "تسجيل العينة وبدء إدخال النتيجة", "SpecimenSvg", resources, 210)
+        SilaLabChrome.ConfigureCommand(Me.BtnSaveDraft, "BtnSaveDraft", "حفظ", "حفظ النتيجة", "SaveSvg", resources, 92)
+        SilaLabChrome.ConfigureCommand(Me.BtnPublish, "BtnPublish", "حفظ وطباعة", "حفظ النتيجة ثم معاينتها للطباعة", "SavePrintSvg", resources, 132)
+        SilaLabChrome.ConfigureCommand(Me.BtnPreview, "BtnPreview", "معاينة التقرير", "معاينة تقرير النتيجة", "PreviewSvg", resources, 130)
+        SilaLabChrome.ConfigureCommand(Me.BtnMoreActions, "BtnMoreActions", "إجراءات أخرى", "تصحيح نتيجة محفوظة أو عرض سجل النسخ", "MoreSvg", resources, 122)
+        SilaLabChrome.ConfigureCommand(Me.BtnCorrect, "BtnCorrect", "تصحيح النتيجة", "تصحيح نتيجة محفوظة مع حفظ النسخة السابقة", "CorrectSvg", resources, 120)
+        SilaLabChrome.ConfigureCommand(Me.BtnRevisions, "BtnRevisions", "سجل النسخ", "نسخ النتيجة السابقة", "OlderSvg", resources, 110)
         Me.components = New System.ComponentModel.Container()
         For Each commandButton In New SimpleButton() {Me.BtnCorrect, Me.BtnRevisions}
             commandButton.Visible = False
@@ -507,11 +507,11 @@ Partial Class FrmLabResultEditor
         '
         'StatusLabel
         '
-        VelratoLabChrome.ConfigureStatus(Me.StatusLabel, "StatusLabel", "الحقول الفارغة لا تُطبع ولا تُعد نتائج طبيعية.")
+        SilaLabChrome.ConfigureStatus(Me.StatusLabel, "StatusLabel", "الحقول الفارغة لا تُطبع ولا تُعد نتائج طبيعية.")
         '
         'Form
         '
-        VelratoLabChrome.ApplyFormIdentity(Me, "FrmLabResultEditor", "المختبر | نتيجة التحليل", New Drawing.Size(960, 670), New Drawing.Size(790, 540))
+        SilaLabChrome.ApplyFormIdentity(Me, "FrmLabResultEditor", "المختبر | نتيجة التحليل", New Drawing.Size(960, 670), New Drawing.Size(790, 540))
         Me.Controls.Add(Me.Grid)
         Me.Controls.Add(Me.PreviousPanel)
         Me.Controls.Add(Me.NarrativeEditor)

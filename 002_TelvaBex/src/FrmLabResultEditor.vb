@@ -310,7 +310,7 @@ Public Class FrmLabResultEditor
         RaiseEvent GuidanceChanged(message, state = "error")
         ' "error" maps to Failure and is the only state reported to hosts as an error. "sample"
         ' maps to Warning, "published" to Success, and anything else to Information.
-        VelratoLabChrome.SetGuidance(StatusLabel, message, If(state = "error", LabGuidanceKind.Failure, If(state = "sample", LabGuidanceKind.Warning, If(state = "published", LabGuidanceKind.Success, LabGuidanceKind.Information))))
+        SilaLabChrome.SetGuidance(StatusLabel, message, If(state = "error", LabGuidanceKind.Failure, If(state = "sample", LabGuidanceKind.Warning, If(state = "published", LabGuidanceKind.Success, LabGuidanceKind.Information))))
     End Sub
 
     Private Sub MoreActionsClicked(sender As Object, e As EventArgs) Handles BtnMoreActions.Click
@@ -833,7 +833,7 @@ Public Class FrmLabResultEditor
         If e.RowHandle < 0 Then Return
         Dim row = View.GetDataRow(e.RowHandle)
         If row Is Nothing Then Return
-        If Equals(e.Column, ColResult) OrElse Equals(e.Column, ColUnit) OrElse Equals(e.Column, ColExpected) Then VelratoLabChrome.ApplyMixedTextCell(e.Appearance, CellText(row, e.Column))
+        If Equals(e.Column, ColResult) OrElse Equals(e.Column, ColUnit) OrElse Equals(e.Column, ColExpected) Then SilaLabChrome.ApplyMixedTextCell(e.Appearance, CellText(row, e.Column))
         ' Any non-empty flag from comparing value and range highlights the result cell.
         If Equals(e.Column, ColResult) AndAlso LabResultService.FlagFromExpected(Convert.ToString(row("ValueText"), Globalization.CultureInfo.CurrentCulture), Convert.ToString(row("ExpectedText"), Globalization.CultureInfo.CurrentCulture)).Length <> 0 Then
             e.Appearance.BackColor = FrmLabWorklist.RowTint(VelratoWorkspaceThemeHelper.WarningColor)
@@ -929,7 +929,7 @@ Public Class FrmLabResultEditor
         Dim row = View.GetFocusedDataRow()
         If row Is Nothing Then Return
         Dim textEditor = TryCast(View.ActiveEditor, TextEdit)
-        If textEditor IsNot Nothing AndAlso (Equals(View.FocusedColumn, ColResult) OrElse Equals(View.FocusedColumn, ColUnit) OrElse Equals(View.FocusedColumn, ColExpected)) Then VelratoLabChrome.ApplyMixedTextEditor(textEditor, CellText(row, View.FocusedColumn))
+        If textEditor IsNot Nothing AndAlso (Equals(View.FocusedColumn, ColResult) OrElse Equals(View.FocusedColumn, ColUnit) OrElse Equals(View.FocusedColumn, ColExpected)) Then SilaLabChrome.ApplyMixedTextEditor(textEditor, CellText(row, View.FocusedColumn))
         Dim editor = TryCast(View.ActiveEditor, DevExpress.XtraEditors.ComboBoxEdit)
         If editor Is Nothing OrElse row Is Nothing Then Return
         Dim kind = Convert.ToString(row("FieldKind"), Globalization.CultureInfo.InvariantCulture)

@@ -66,15 +66,15 @@ Partial Class FrmLabSpecimenTubes
         '
         'HeaderLabel
         '
-        VelratoLabChrome.ConfigureHeader(Me.HeaderLabel, "HeaderLabel", "أنابيب الطلب")
+        SilaLabChrome.ConfigureHeader(Me.HeaderLabel, "HeaderLabel", "أنابيب الطلب")
         '
         'DescriptionLabel
         '
-        VelratoLabChrome.ConfigureDescription(Me.DescriptionLabel, "DescriptionLabel", "حدّد التحاليل في الجدول العلوي ثم اختر الإجراء؛ الأنبوب المختار في الجدول السفلي هو هدف الإضافة والطباعة والرفض.")
+        SilaLabChrome.ConfigureDescription(Me.DescriptionLabel, "DescriptionLabel", "حدّد التحاليل في الجدول العلوي ثم اختر الإجراء؛ الأنبوب المختار في الجدول السفلي هو هدف الإضافة والطباعة والرفض.")
         '
         'Body
         '
-        VelratoLabChrome.ConfigureBody(Me.Body, "Body")
+        SilaLabChrome.ConfigureBody(Me.Body, "Body")
         Me.Body.ColumnCount = 1
         Me.Body.RowCount = 2
         Me.Body.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100.0!))
@@ -85,13 +85,13 @@ Partial Class FrmLabSpecimenTubes
         '
         'TestsGroup
         '
-        VelratoLabChrome.ConfigureGroup(Me.TestsGroup, "TestsGroup", "تحاليل الطلب")
+        SilaLabChrome.ConfigureGroup(Me.TestsGroup, "TestsGroup", "تحاليل الطلب")
         Me.TestsGroup.Dock = DockStyle.Fill
         Me.TestsGroup.Controls.Add(Me.TestsGrid)
         '
         'TestsGrid
         '
-        VelratoLabChrome.ConfigureGrid(Me.TestsGrid, Me.TestsView, "TestsGrid", "TestsView", True)
+        SilaLabChrome.ConfigureGrid(Me.TestsGrid, Me.TestsView, "TestsGrid", "TestsView", True)
         Me.TestsGrid.RepositoryItems.Add(Me.RepoSelected)
         Me.TestsView.OptionsBehavior.Editable = True
         '
@@ -167,13 +167,13 @@ Partial Class FrmLabSpecimenTubes
         '
         'TubesGroup
         '
-        VelratoLabChrome.ConfigureGroup(Me.TubesGroup, "TubesGroup", "أنابيب الطلب")
+        SilaLabChrome.ConfigureGroup(Me.TubesGroup, "TubesGroup", "أنابيب الطلب")
         Me.TubesGroup.Dock = DockStyle.Fill
         Me.TubesGroup.Controls.Add(Me.TubesGrid)
         '
         'TubesGrid
         '
-        VelratoLabChrome.ConfigureGrid(Me.TubesGrid, Me.TubesView, "TubesGrid", "TubesView", True)
+        SilaLabChrome.ConfigureGrid(Me.TubesGrid, Me.TubesView, "TubesGrid", "TubesView", True)
         '
         'ColTubeCode
         '
@@ -249,35 +249,35 @@ Partial Class FrmLabSpecimenTubes
         '
         'Commands
         '
-        VelratoLabChrome.ConfigureRail(Me.Commands, "Commands", DockStyle.Bottom)
+        SilaLabChrome.ConfigureRail(Me.Commands, "Commands", DockStyle.Bottom)
         '
         'BtnAutoTubes
         '
-        VelratoLabChrome.ConfigureCommand(Me.BtnAutoTubes, "BtnAutoTubes", "أنابيب تلقائية", "أنبوب لكل نوع تحتاجه التحاليل بلا أنبوب، ثم ملصق لكل أنبوب", "AutoTubesSvg", designerResources, 128)
+        SilaLabChrome.ConfigureCommand(Me.BtnAutoTubes, "BtnAutoTubes", "أنابيب تلقائية", "أنبوب لكل نوع تحتاجه التحاليل بلا أنبوب، ثم ملصق لكل أنبوب", "AutoTubesSvg", designerResources, 128)
         '
         'BtnNewTube
         '
-        VelratoLabChrome.ConfigureCommand(Me.BtnNewTube, "BtnNewTube", "أنبوب جديد للمحدد", "إنشاء أنبوب جديد للتحاليل المحددة وطباعة ملصقه", "NewTubeSvg", designerResources, 145)
+        SilaLabChrome.ConfigureCommand(Me.BtnNewTube, "BtnNewTube", "أنبوب جديد للمحدد", "إنشاء أنبوب جديد للتحاليل المحددة وطباعة ملصقه", "NewTubeSvg", designerResources, 145)
         '
         'BtnAddToTube
         '
-        VelratoLabChrome.ConfigureCommand(Me.BtnAddToTube, "BtnAddToTube", "إضافة إلى الأنبوب", "إضافة التحاليل المحددة إلى الأنبوب المختار في الجدول السفلي", "LinkSvg", designerResources, 150)
+        SilaLabChrome.ConfigureCommand(Me.BtnAddToTube, "BtnAddToTube", "إضافة إلى الأنبوب", "إضافة التحاليل المحددة إلى الأنبوب المختار في الجدول السفلي", "LinkSvg", designerResources, 150)
         '
         'BtnRemoveFromTube
         '
-        VelratoLabChrome.ConfigureCommand(Me.BtnRemoveFromTube, "BtnRemoveFromTube", "إخراج من أنبوبه", "إخراج التحليل المحدد من أنبوبه (قبل حفظ نتيجته) مع سبب", "UnlinkSvg", designerResources, 130)
+        SilaLabChrome.ConfigureCommand(Me.BtnRemoveFromTube, "BtnRemoveFromTube", "إخراج من أنبوبه", "إخراج التحليل المحدد من أنبوبه (قبل حفظ نتيجته) مع سبب", "UnlinkSvg", designerResources, 130)
         '
         'BtnPrintLabel
         '
-        VelratoLabChrome.ConfigureCommand(Me.BtnPrintLabel, "BtnPrintLabel", "طباعة الملصق", "طباعة ملصق الأنبوب المختار", "LabelSvg", designerResources, 118)
+        SilaLabChrome.ConfigureCommand(Me.BtnPrintLabel, "BtnPrintLabel", "طباعة الملصق", "طباعة ملصق الأنبوب المختار", "LabelSvg", designerResources, 118)
         '
         'BtnPrintAll
         '
-        VelratoLabChrome.ConfigureCommand(Me.BtnPrintAll, "BtnPrintAll", "كل الملصقات", "طباعة ملصق لكل أنبوب نشط في الطلب", "AllLabelsSvg", designerResources, 112)
+        SilaLabChrome.ConfigureCommand(Me.BtnPrintAll, "BtnPrintAll", "كل الملصقات", "طباعة ملصق لكل أنبوب نشط في الطلب", "AllLabelsSvg", designerResources, 112)
         '
         'BtnRejectTube
         '
-        VelratoLabChrome.ConfigureCommand(Me.BtnRejectTube, "BtnRejectTube", "رفض الأنبوب", "رفض الأنبوب المختار مع ملاحظة؛ تحاليله تحتاج أنبوبًا جديدًا", "RejectSvg", designerResources, 115)
+        SilaLabChrome.ConfigureCommand(Me.BtnRejectTube, "BtnRejectTube", "رفض الأنبوب", "رفض الأنبوب المختار مع ملاحظة؛ تحاليله تحتاج أنبوبًا جديدًا", "RejectSvg", designerResources, 115)
         For Each commandButton In {Me.BtnAutoTubes, Me.BtnNewTube, Me.BtnAddToTube, Me.BtnRemoveFromTube, Me.BtnPrintLabel, Me.BtnPrintAll, Me.BtnRejectTube}
             commandButton.Tag = commandButton.Width
         Next
@@ -285,8 +285,8 @@ Partial Class FrmLabSpecimenTubes
         '
         'StatusLabel
         '
-        VelratoLabChrome.ConfigureStatus(Me.StatusLabel, "StatusLabel", "حدّد التحاليل ثم اختر: أنبوب جديد أو إضافة إلى الأنبوب المختار.")
-        VelratoLabChrome.ApplyFormIdentity(Me, "FrmLabSpecimenTubes", "المختبر | أنابيب الطلب", New Size(1180, 600), New Size(960, 520))
+        SilaLabChrome.ConfigureStatus(Me.StatusLabel, "StatusLabel", "حدّد التحاليل ثم اختر: أنبوب جديد أو إضافة إلى الأنبوب المختار.")
+        SilaLabChrome.ApplyFormIdentity(Me, "FrmLabSpecimenTubes", "المختبر | أنابيب الطلب", New Size(1180, 600), New Size(960, 520))
         Me.KeyPreview = True
         Me.Controls.Add(Me.Body)
         Me.Controls.Add(Me.StatusLabel)

@@ -172,7 +172,7 @@ Public Class FrmLabSpecimenTubes
     End Sub
 
     Private Sub SetGuidance(message As String, isError As Boolean)
-        VelratoLabChrome.SetGuidance(StatusLabel, message, If(isError, LabGuidanceKind.Danger, LabGuidanceKind.Neutral))
+        SilaLabChrome.SetGuidance(StatusLabel, message, If(isError, LabGuidanceKind.Danger, LabGuidanceKind.Neutral))
     End Sub
 
     Friend Sub ArrangeCommands() Handles Me.Resize
@@ -260,7 +260,7 @@ Public Class FrmLabSpecimenTubes
         ElseIf Convert.ToInt64(row("SpecimenID"), CultureInfo.InvariantCulture) <= 0L AndAlso Convert.ToString(row("Status"), CultureInfo.InvariantCulture) <> "Completed" Then
             tint = FrmLabWorklist.RowTint(VelratoWorkspaceThemeHelper.WarningColor)
         End If
-        VelratoLabChrome.ApplyStateRowStyle(view, e, tint)
+        SilaLabChrome.ApplyStateRowStyle(view, e, tint)
     End Sub
 
     Private Function ChosenIds() As List(Of Guid)

@@ -63,7 +63,7 @@ Partial Public Class FrmLabTemplateMap
             SyncOptionsColumn(Nothing)
             StatusLabel.Text = "حُذف «" & label & "»؛ احفظ لتطبيق النسخة الجديدة. النتائج السابقة لا تتغير."
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.DeleteFocusedField", ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.DeleteFocusedField", ex.Message)
         End Try
     End Sub
 
@@ -235,7 +235,7 @@ Partial Public Class FrmLabTemplateMap
                 If(serviceId > 0, "حُفظ التحليل ورُبط بالخدمة. النتائج السابقة لم تتغير.",
                 "حُفظ القالب. اختر خدمة لربطه بها.")) & If(String.IsNullOrEmpty(mapNotice), "", " " & mapNotice)
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabTemplateMap.SaveClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
@@ -257,7 +257,7 @@ Partial Public Class FrmLabTemplateMap
             RestoreSelection(serviceId, "")
             StatusLabel.Text = "استُعيد القالب الافتراضي لهذه الخدمة."
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.RestoreClicked", ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.RestoreClicked", ex.Message)
         End Try
     End Sub
 
@@ -304,7 +304,7 @@ Partial Public Class FrmLabTemplateMap
         Catch ex As Exception
             ' With no data source, TubeTypeFollowsTemplate returns early and no tube is shown.
             TubeTypeSelector.Properties.DataSource = Nothing
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.LoadTubeTypes", ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.LoadTubeTypes", ex.Message)
         Finally
             tubeBinding = False
         End Try
@@ -344,7 +344,7 @@ Partial Public Class FrmLabTemplateMap
                 "حُفظ نوع الأنبوب للقالب؛ يُطبع على ملصقات العينات الجديدة.",
                 "أُلغي نوع الأنبوب للقالب.")
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.TubeTypeChanged", ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.TubeTypeChanged", ex.Message)
         End Try
     End Sub
 
@@ -403,7 +403,7 @@ Partial Public Class FrmLabTemplateMap
                 "حُفظ السطر؛ يُطبع تحت التحليل في النتائج الجديدة، وللنتائج المحفوظة بزر «تحديث».",
                 "أُلغي السطر؛ لن يُطبع شيء تحت التحليل.")
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.PrintNoteLeft", ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.PrintNoteLeft", ex.Message)
         End Try
     End Sub
 
@@ -413,7 +413,7 @@ Partial Public Class FrmLabTemplateMap
         Try
             LabTemplateSettingsService.SetTemplatePrintNote(ConnectionString, templateId, note, CurrentUser)
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.ApplyPrintNoteAfterSave", ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.ApplyPrintNoteAfterSave", ex.Message)
         End Try
     End Sub
 
@@ -423,7 +423,7 @@ Partial Public Class FrmLabTemplateMap
         Try
             LabTemplateSettingsService.SetTemplateTubeType(ConnectionString, templateId, tubeTypeId, CurrentUser)
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.ApplyTubeTypeAfterSave", ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.ApplyTubeTypeAfterSave", ex.Message)
         End Try
     End Sub
 
@@ -447,7 +447,7 @@ Partial Public Class FrmLabTemplateMap
                 screen.ShowDialog(Me)
             End Using
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.OpenDeviceCenter", "تعذر فتح أجهزة التحاليل: " & ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.OpenDeviceCenter", "تعذر فتح أجهزة التحاليل: " & ex.Message)
         End Try
     End Sub
 

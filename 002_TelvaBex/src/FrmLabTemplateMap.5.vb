@@ -28,7 +28,7 @@ Partial Public Class FrmLabTemplateMap
             BtnSave.Enabled = True
             StatusLabel.Text = "نسخة جديدة مستقلة؛ احفظها ثم اختر خدمة أخرى لربطها من المزيد. خدمة المصدر لن تتغير."
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.CopyClicked", ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.CopyClicked", ex.Message)
         End Try
     End Sub
 
@@ -57,7 +57,7 @@ Partial Public Class FrmLabTemplateMap
             RestoreSelection(serviceID, focusedField)
             StatusLabel.Text = "رُبطت الخدمة بالقالب. النتائج المنشورة سابقاً لم تتغير."
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.MapClicked", ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.MapClicked", ex.Message)
         End Try
     End Sub
 
@@ -123,7 +123,7 @@ Partial Public Class FrmLabTemplateMap
         Catch ex As Exception
             ' The status bar shows the short message, and the details dialog keeps the full
             ' exception.
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.",
                                            ex, "FrmLabTemplateMap.ApproveReferenceClicked", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
@@ -167,7 +167,7 @@ Partial Public Class FrmLabTemplateMap
             LabResultPrinting.RestoreLayoutBackup(ConnectionString, sender Is MenuRestoreGrouped)
             StatusLabel.Text = "تم استرجاع التصميم السابق؛ لن يعاد إصلاحه تلقائياً."
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.RestoreDesignClicked", ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.RestoreDesignClicked", ex.Message)
         End Try
     End Sub
 
@@ -182,7 +182,7 @@ Partial Public Class FrmLabTemplateMap
             Try
                 LabResultPrinting.ApplySavedLayout(previewReport, ConnectionString, groupedReport)
             Catch ex As Exception
-                SilaFailureDiagnostics.Capture(ex, "FrmLabTemplateMap.OpenSavedDesign", "", Nothing)
+                VelratoFailureDiagnostics.Capture(ex, "FrmLabTemplateMap.OpenSavedDesign", "", Nothing)
                 If XtraMessageBox.Show(Me, "تعذر فتح التصميم المحفوظ." & Environment.NewLine &
                         "فتح التصميم الافتراضي الآن سيستبدل التصميم القديم عند حفظه. هل تتابع؟",
                         "تصميم المختبر", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) <> DialogResult.Yes Then Return
@@ -206,7 +206,7 @@ Partial Public Class FrmLabTemplateMap
                 designer.ShowDialog(Me)
             End Using
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.DesignSelectionClicked", "تعذر فتح التصميم: " & ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.DesignSelectionClicked", "تعذر فتح التصميم: " & ex.Message)
         Finally
             ' This also runs after the early Return when the warning is declined. The designer has
             ' already closed, so its report is released here.
@@ -231,7 +231,7 @@ Partial Public Class FrmLabTemplateMap
             RestoreSelection(serviceID, "")
             StatusLabel.Text = "فُك ربط الخدمة بالقالب. النتائج القديمة محفوظة."
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.UnmapClicked", ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmLabTemplateMap.UnmapClicked", ex.Message)
         End Try
     End Sub
 

@@ -130,26 +130,26 @@ Partial Class FrmLabTemplateMap
         '
         'HeaderLabel
         '
-        VelratoLabChrome.ConfigureHeader(Me.HeaderLabel, "HeaderLabel", "إعداد قوالب المختبر")
+        SilaLabChrome.ConfigureHeader(Me.HeaderLabel, "HeaderLabel", "إعداد قوالب المختبر")
         '
         'DescriptionLabel
         '
-        VelratoLabChrome.ConfigureDescription(Me.DescriptionLabel, "DescriptionLabel", "اختر الخدمة من الدليل، عدّل حقول قالبها ثم احفظ؛ الحفظ ينشئ نسخة جديدة ولا يغيّر النتائج السابقة.")
+        SilaLabChrome.ConfigureDescription(Me.DescriptionLabel, "DescriptionLabel", "اختر الخدمة من الدليل، عدّل حقول قالبها ثم احفظ؛ الحفظ ينشئ نسخة جديدة ولا يغيّر النتائج السابقة.")
         '
         'TemplateGroup
         '
-        VelratoLabChrome.ConfigureGroup(Me.TemplateGroup, "TemplateGroup", "القالب")
+        SilaLabChrome.ConfigureGroup(Me.TemplateGroup, "TemplateGroup", "القالب")
         Me.TemplateGroup.Dock = System.Windows.Forms.DockStyle.Top
-        Me.TemplateGroup.Height = VelratoLabChrome.PairGroupHeight(4)
+        Me.TemplateGroup.Height = SilaLabChrome.PairGroupHeight(4)
         Me.TemplateGroup.Controls.Add(Me.Header)
         '
         'Header
         '
-        VelratoLabChrome.ConfigurePairGrid(Me.Header, "Header", 3, 4)
+        SilaLabChrome.ConfigurePairGrid(Me.Header, "Header", 3, 4)
         '
         'ServiceSelector
         '
-        VelratoLabChrome.ConfigureEditor(Me.ServiceSelector, "ServiceSelector", "")
+        SilaLabChrome.ConfigureEditor(Me.ServiceSelector, "ServiceSelector", "")
         Me.ServiceSelector.Properties.NullText = "اختر خدمة المختبر"
         Me.ServiceSelector.Properties.DisplayMember = "ItemName"
         Me.ServiceSelector.Properties.ValueMember = "ItemID"
@@ -228,7 +228,7 @@ Partial Class FrmLabTemplateMap
         '
         'TemplateSelector
         '
-        VelratoLabChrome.ConfigureEditor(Me.TemplateSelector, "TemplateSelector", "")
+        SilaLabChrome.ConfigureEditor(Me.TemplateSelector, "TemplateSelector", "")
         Me.TemplateSelector.Properties.NullText = "اختر قالب النتيجة"
         Me.TemplateSelector.Properties.DisplayMember = "TemplateTitle"
         Me.TemplateSelector.Properties.ValueMember = "IDNumber"
@@ -295,7 +295,7 @@ Partial Class FrmLabTemplateMap
         '
         'OrderEditor
         '
-        VelratoLabChrome.ConfigureEditor(Me.OrderEditor, "OrderEditor", "بلا رقم")
+        SilaLabChrome.ConfigureEditor(Me.OrderEditor, "OrderEditor", "بلا رقم")
         Me.OrderEditor.Properties.IsFloatValue = False
         Me.OrderEditor.Properties.MinValue = 0D
         Me.OrderEditor.Properties.MaxValue = 99999D
@@ -305,19 +305,19 @@ Partial Class FrmLabTemplateMap
         '
         'NameEditor
         '
-        VelratoLabChrome.ConfigureEditor(Me.NameEditor, "NameEditor", "مثل CBC")
+        SilaLabChrome.ConfigureEditor(Me.NameEditor, "NameEditor", "مثل CBC")
         Me.NameEditor.Properties.MaxLength = 200
         Me.NameEditor.ToolTip = "اسم القالب"
         '
         'TitleEditor
         '
-        VelratoLabChrome.ConfigureEditor(Me.TitleEditor, "TitleEditor", "عنوان التقرير المطبوع")
+        SilaLabChrome.ConfigureEditor(Me.TitleEditor, "TitleEditor", "عنوان التقرير المطبوع")
         Me.TitleEditor.Properties.MaxLength = 200
         Me.TitleEditor.ToolTip = "عنوان التقرير المطبوع"
         '
         'KindSelector
         '
-        VelratoLabChrome.ConfigureEditor(Me.KindSelector, "KindSelector", "نوع النتيجة")
+        SilaLabChrome.ConfigureEditor(Me.KindSelector, "KindSelector", "نوع النتيجة")
         Me.KindSelector.Properties.Buttons.Clear()
         Me.KindSelector.Properties.Buttons.Add(New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Combo))
         Me.KindSelector.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
@@ -326,7 +326,7 @@ Partial Class FrmLabTemplateMap
         '
         'TubeTypeSelector
         '
-        VelratoLabChrome.ConfigureEditor(Me.TubeTypeSelector, "TubeTypeSelector", "")
+        SilaLabChrome.ConfigureEditor(Me.TubeTypeSelector, "TubeTypeSelector", "")
         Me.TubeTypeSelector.Properties.NullText = "اختياري، مثل EDTA"
         Me.TubeTypeSelector.Properties.DisplayMember = "LabelText"
         Me.TubeTypeSelector.Properties.ValueMember = "IDNumber"
@@ -339,20 +339,20 @@ Partial Class FrmLabTemplateMap
         '
         'PrintNoteEditor
         '
-        VelratoLabChrome.ConfigureEditor(Me.PrintNoteEditor, "PrintNoteEditor", "اختياري، مثل: By Electro Chemiluminescence Immuno Assay")
+        SilaLabChrome.ConfigureEditor(Me.PrintNoteEditor, "PrintNoteEditor", "اختياري، مثل: By Electro Chemiluminescence Immuno Assay")
         Me.PrintNoteEditor.Properties.MaxLength = 300
         Me.PrintNoteEditor.ToolTip = "سطر يُطبع مائلًا تحت اسم التحليل في التقرير، مثل طريقة القياس. فارغ = لا يُطبع شيء"
         '
         'Header pairs
         '
-        VelratoLabChrome.PlacePair(Me.Header, Me.ServiceCaption, "ServiceCaption", "الخدمة:", Me.ServiceSelector, 0, 0, False)
-        VelratoLabChrome.PlacePair(Me.Header, Me.TemplateCaption, "TemplateCaption", "القالب:", Me.TemplateSelector, 1, 0, False)
-        VelratoLabChrome.PlacePair(Me.Header, Me.OrderCaption, "OrderCaption", "رقم الترتيب:", Me.OrderEditor, 2, 0, False)
-        VelratoLabChrome.PlacePair(Me.Header, Me.NameCaption, "NameCaption", "اسم القالب:", Me.NameEditor, 0, 1, False)
-        VelratoLabChrome.PlacePair(Me.Header, Me.TitleCaption, "TitleCaption", "عنوان الطباعة:", Me.TitleEditor, 1, 1, False)
-        VelratoLabChrome.PlacePair(Me.Header, Me.KindCaption, "KindCaption", "نوع النتيجة:", Me.KindSelector, 2, 1, False)
-        VelratoLabChrome.PlacePair(Me.Header, Me.TubeCaption, "TubeCaption", "الأنبوب:", Me.TubeTypeSelector, 0, 2, False)
-        VelratoLabChrome.PlacePair(Me.Header, Me.PrintNoteCaption, "PrintNoteCaption", "ملاحظة تُطبع:", Me.PrintNoteEditor, 0, 3, True)
+        SilaLabChrome.PlacePair(Me.Header, Me.ServiceCaption, "ServiceCaption", "الخدمة:", Me.ServiceSelector, 0, 0, False)
+        SilaLabChrome.PlacePair(Me.Header, Me.TemplateCaption, "TemplateCaption", "القالب:", Me.TemplateSelector, 1, 0, False)
+        SilaLabChrome.PlacePair(Me.Header, Me.OrderCaption, "OrderCaption", "رقم الترتيب:", Me.OrderEditor, 2, 0, False)
+        SilaLabChrome.PlacePair(Me.Header, Me.NameCaption, "NameCaption", "اسم القالب:", Me.NameEditor, 0, 1, False)
+        SilaLabChrome.PlacePair(Me.Header, Me.TitleCaption, "TitleCaption", "عنوان الطباعة:", Me.TitleEditor, 1, 1, False)
+        SilaLabChrome.PlacePair(Me.Header, Me.KindCaption, "KindCaption", "نوع النتيجة:", Me.KindSelector, 2, 1, False)
+        SilaLabChrome.PlacePair(Me.Header, Me.TubeCaption, "TubeCaption", "الأنبوب:", Me.TubeTypeSelector, 0, 2, False)
+        SilaLabChrome.PlacePair(Me.Header, Me.PrintNoteCaption, "PrintNoteCaption", "ملاحظة تُطبع:", Me.PrintNoteEditor, 0, 3, True)
         '
         'FieldGrid
         '
@@ -456,21 +456,21 @@ Partial Class FrmLabTemplateMap
         '
         'Commands
         '
-        VelratoLabChrome.ConfigureRail(Me.Commands, "Commands", System.Windows.Forms.DockStyle.Bottom)
-        VelratoLabChrome.ConfigureCommand(Me.BtnSave, "BtnSave", "حفظ", "حفظ القالب (Ctrl+S)", "SaveSvg", resources, 112)
-        VelratoLabChrome.ConfigureCommand(Me.BtnNew, "BtnNew", "قالب جديد", "إنشاء قالب نتيجة جديد (لا يُنشئ خدمة جديدة)", "NewSvg", resources, 112)
-        VelratoLabChrome.ConfigureCommand(Me.BtnDeleteField, "BtnDeleteField", "حذف السطر", "حذف السطر المحدد من حقول القالب (أو مفتاح Delete أثناء التعديل)؛ يُحذف من النسخة الجديدة عند الحفظ ولا تتغير نتائج المرضى السابقة", "DeleteSvg", resources, 112)
-        VelratoLabChrome.ConfigureCommand(Me.BtnAdvanced, "BtnAdvanced", "المزيد", "تصميم التقرير، استعادة الافتراضي، التحديث، ربط ونسخ القوالب، المجالات المرجعية، الأجهزة، الأنابيب والملصقات", "MoreSvg", resources, 112)
+        SilaLabChrome.ConfigureRail(Me.Commands, "Commands", System.Windows.Forms.DockStyle.Bottom)
+        SilaLabChrome.ConfigureCommand(Me.BtnSave, "BtnSave", "حفظ", "حفظ القالب (Ctrl+S)", "SaveSvg", resources, 112)
+        SilaLabChrome.ConfigureCommand(Me.BtnNew, "BtnNew", "قالب جديد", "إنشاء قالب نتيجة جديد (لا يُنشئ خدمة جديدة)", "NewSvg", resources, 112)
+        SilaLabChrome.ConfigureCommand(Me.BtnDeleteField, "BtnDeleteField", "حذف السطر", "حذف السطر المحدد من حقول القالب (أو مفتاح Delete أثناء التعديل)؛ يُحذف من النسخة الجديدة عند الحفظ ولا تتغير نتائج المرضى السابقة", "DeleteSvg", resources, 112)
+        SilaLabChrome.ConfigureCommand(Me.BtnAdvanced, "BtnAdvanced", "المزيد", "تصميم التقرير، استعادة الافتراضي، التحديث، ربط ونسخ القوالب، المجالات المرجعية، الأجهزة، الأنابيب والملصقات", "MoreSvg", resources, 112)
         Me.Commands.Controls.AddRange(New System.Windows.Forms.Control() {Me.BtnSave, Me.BtnNew, Me.BtnDeleteField, Me.BtnAdvanced})
-        VelratoLabChrome.ConfigureCommand(Me.BtnEdit, "BtnEdit", "تعديل", "تعديل حقول القالب المختار؛ الحفظ ينشئ نسخة جديدة", "EditSvg", resources, 112)
-        VelratoLabChrome.ConfigureCommand(Me.BtnRestore, "BtnRestore", "استعادة الافتراضي", "استعادة القالب الافتراضي لهذه الخدمة", "RestoreSvg", resources, 112)
-        VelratoLabChrome.ConfigureCommand(Me.BtnDesign, "BtnDesign", "تصميم التقرير", "تصميم تقرير النتيجة المفردة أو المجمعة", "DesignerSvg", resources, 112)
-        VelratoLabChrome.ConfigureCommand(Me.BtnRefresh, "BtnRefresh", "تحديث", "تحديث الدليل والقوالب", "RefreshSvg", resources, 112)
-        VelratoLabChrome.ConfigureCommand(Me.BtnMap, "BtnMap", "ربط الخدمة", "ربط الخدمة بقالب آخر", "LinkSvg", resources, 112)
-        VelratoLabChrome.ConfigureCommand(Me.BtnApproveReference, "BtnApproveReference", "اعتماد مرجع", "اعتماد المجال المرجعي للحقل المختار", "ReferenceSvg", resources, 112)
-        VelratoLabChrome.ConfigureCommand(Me.BtnSuggestions, "BtnSuggestions", "مقترحات", "مصادر ومقترحات الوحدات والمجالات", "SuggestionsSvg", resources, 112)
-        VelratoLabChrome.ConfigureCommand(Me.BtnMethodSettings, "BtnMethodSettings", "أجهزة التحاليل", "أجهزة التحاليل وربط الأكواد", "DevicesSvg", resources, 112)
-        VelratoLabChrome.ConfigureCommand(Me.BtnUnmap, "BtnUnmap", "فك الربط", "فك ربط الخدمة بالقالب", "UnlinkSvg", resources, 112)
+        SilaLabChrome.ConfigureCommand(Me.BtnEdit, "BtnEdit", "تعديل", "تعديل حقول القالب المختار؛ الحفظ ينشئ نسخة جديدة", "EditSvg", resources, 112)
+        SilaLabChrome.ConfigureCommand(Me.BtnRestore, "BtnRestore", "استعادة الافتراضي", "استعادة القالب الافتراضي لهذه الخدمة", "RestoreSvg", resources, 112)
+        SilaLabChrome.ConfigureCommand(Me.BtnDesign, "BtnDesign", "تصميم التقرير", "تصميم تقرير النتيجة المفردة أو المجمعة", "DesignerSvg", resources, 112)
+        SilaLabChrome.ConfigureCommand(Me.BtnRefresh, "BtnRefresh", "تحديث", "تحديث الدليل والقوالب", "RefreshSvg", resources, 112)
+        SilaLabChrome.ConfigureCommand(Me.BtnMap, "BtnMap", "ربط الخدمة", "ربط الخدمة بقالب آخر", "LinkSvg", resources, 112)
+        SilaLabChrome.ConfigureCommand(Me.BtnApproveReference, "BtnApproveReference", "اعتماد مرجع", "اعتماد المجال المرجعي للحقل المختار", "ReferenceSvg", resources, 112)
+        SilaLabChrome.ConfigureCommand(Me.BtnSuggestions, "BtnSuggestions", "مقترحات", "مصادر ومقترحات الوحدات والمجالات", "SuggestionsSvg", resources, 112)
+        SilaLabChrome.ConfigureCommand(Me.BtnMethodSettings, "BtnMethodSettings", "أجهزة التحاليل", "أجهزة التحاليل وربط الأكواد", "DevicesSvg", resources, 112)
+        SilaLabChrome.ConfigureCommand(Me.BtnUnmap, "BtnUnmap", "فك الربط", "فك ربط الخدمة بالقالب", "UnlinkSvg", resources, 112)
         For Each nativeButton In New DevExpress.XtraEditors.SimpleButton() {Me.BtnEdit, Me.BtnRestore, Me.BtnDesign, Me.BtnRefresh, Me.BtnMap, Me.BtnApproveReference, Me.BtnSuggestions, Me.BtnMethodSettings, Me.BtnUnmap}
             nativeButton.Visible = False
             Me.components.Add(nativeButton)
@@ -523,12 +523,12 @@ Partial Class FrmLabTemplateMap
             {Me.MenuRepairSingle, "PreviewSvg"},
             {Me.MenuRepairGrouped, "PreviewSvg"}}
         For Each menuImage In menuImages
-            menuImage.Key.Image = New DevExpress.Utils.Svg.SvgBitmap(VelratoLabChrome.LoadSvg(resources, menuImage.Value)).Render(New System.Drawing.Size(16, 16), Nothing, DevExpress.Utils.DefaultBoolean.False, DevExpress.Utils.DefaultBoolean.False)
+            menuImage.Key.Image = New DevExpress.Utils.Svg.SvgBitmap(SilaLabChrome.LoadSvg(resources, menuImage.Value)).Render(New System.Drawing.Size(16, 16), Nothing, DevExpress.Utils.DefaultBoolean.False, DevExpress.Utils.DefaultBoolean.False)
         Next
         '
         'StatusLabel
         '
-        VelratoLabChrome.ConfigureStatus(Me.StatusLabel, "StatusLabel", "")
+        SilaLabChrome.ConfigureStatus(Me.StatusLabel, "StatusLabel", "")
         '
         'Body
         '
@@ -685,18 +685,18 @@ Partial Class FrmLabTemplateMap
         '
         'QuickAddBar captions
         '
-        VelratoLabChrome.ConfigureTopCaption(Me.QuickLabelCaption, "QuickLabelCaption", "الاسم")
-        VelratoLabChrome.ConfigureTopCaption(Me.QuickKindCaption, "QuickKindCaption", "النوع")
-        VelratoLabChrome.ConfigureTopCaption(Me.QuickUnitCaption, "QuickUnitCaption", "الوحدة")
-        VelratoLabChrome.ConfigureTopCaption(Me.QuickExpectedCaption, "QuickExpectedCaption", "المعدل الطبيعي")
+        SilaLabChrome.ConfigureTopCaption(Me.QuickLabelCaption, "QuickLabelCaption", "الاسم")
+        SilaLabChrome.ConfigureTopCaption(Me.QuickKindCaption, "QuickKindCaption", "النوع")
+        SilaLabChrome.ConfigureTopCaption(Me.QuickUnitCaption, "QuickUnitCaption", "الوحدة")
+        SilaLabChrome.ConfigureTopCaption(Me.QuickExpectedCaption, "QuickExpectedCaption", "المعدل الطبيعي")
         '
         'QuickAddBar inputs
         '
-        VelratoLabChrome.ConfigureEditor(Me.QuickLabel, "QuickLabel", "تحليل جديد، مثل Ferritin")
+        SilaLabChrome.ConfigureEditor(Me.QuickLabel, "QuickLabel", "تحليل جديد، مثل Ferritin")
         Me.QuickLabel.Margin = New System.Windows.Forms.Padding(2, 4, 2, 4)
         Me.QuickLabel.Properties.MaxLength = 200
         Me.QuickLabel.ToolTip = "اسم التحليل الجديد في هذا القالب؛ Enter ينتقل إلى الخانة التالية"
-        VelratoLabChrome.ConfigureEditor(Me.QuickKind, "QuickKind", "")
+        SilaLabChrome.ConfigureEditor(Me.QuickKind, "QuickKind", "")
         Me.QuickKind.Margin = New System.Windows.Forms.Padding(2, 4, 2, 4)
         Me.QuickKind.ToolTip = "نوع القيمة: رقم، اختيار من قائمة، نص طويل أو تاريخ"
         Me.QuickKind.Properties.Buttons.Clear()
@@ -704,17 +704,17 @@ Partial Class FrmLabTemplateMap
         Me.QuickKind.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
         Me.QuickKind.Properties.Items.AddRange(New DevExpress.XtraEditors.Controls.ImageComboBoxItem() {New DevExpress.XtraEditors.Controls.ImageComboBoxItem("رقم", "Numeric", -1), New DevExpress.XtraEditors.Controls.ImageComboBoxItem("اختيار من قائمة", "Qualitative", -1), New DevExpress.XtraEditors.Controls.ImageComboBoxItem("نص طويل", "Narrative", -1), New DevExpress.XtraEditors.Controls.ImageComboBoxItem("تاريخ", "DateText", -1)})
         Me.QuickKind.EditValue = "Numeric"
-        VelratoLabChrome.ConfigureEditor(Me.QuickUnit, "QuickUnit", "mg/dL")
+        SilaLabChrome.ConfigureEditor(Me.QuickUnit, "QuickUnit", "mg/dL")
         Me.QuickUnit.Margin = New System.Windows.Forms.Padding(2, 4, 2, 4)
         Me.QuickUnit.RightToLeft = System.Windows.Forms.RightToLeft.No
         Me.QuickUnit.Properties.MaxLength = 500
         Me.QuickUnit.ToolTip = "وحدة التحليل (فارغ = 1)، أو عدة وحدات مثل mg/dL|mmol/L. لحقل «اختيار من قائمة»: الخيارات مثل Negative|Positive"
-        VelratoLabChrome.ConfigureEditor(Me.QuickExpected, "QuickExpected", "30 - 400")
+        SilaLabChrome.ConfigureEditor(Me.QuickExpected, "QuickExpected", "30 - 400")
         Me.QuickExpected.Margin = New System.Windows.Forms.Padding(2, 4, 2, 4)
         Me.QuickExpected.RightToLeft = System.Windows.Forms.RightToLeft.No
         Me.QuickExpected.Properties.MaxLength = 500
         Me.QuickExpected.ToolTip = "المعدل الطبيعي (اختياري)، مثل 30 - 400؛ Enter يضيف الحقل"
-        VelratoLabChrome.ConfigureCommand(Me.BtnQuickAdd, "BtnQuickAdd", "إضافة", "إضافة الحقل إلى القالب المختار (مباشرة، بلا نسخة جديدة) أو إلى القالب الذي تعدّله", "AddSvg", resources, 112)
+        SilaLabChrome.ConfigureCommand(Me.BtnQuickAdd, "BtnQuickAdd", "إضافة", "إضافة الحقل إلى القالب المختار (مباشرة، بلا نسخة جديدة) أو إلى القالب الذي تعدّله", "AddSvg", resources, 112)
         Me.BtnQuickAdd.Margin = New System.Windows.Forms.Padding(2, 0, 2, 4)
         Me.BtnQuickAdd.Anchor = System.Windows.Forms.AnchorStyles.Bottom
         '
@@ -748,7 +748,7 @@ Partial Class FrmLabTemplateMap
         '
         'FrmLabTemplateMap form
         '
-        VelratoLabChrome.ApplyFormIdentity(Me, "FrmLabTemplateMap", "المختبر | إعداد القوالب", New System.Drawing.Size(1200, 700), New System.Drawing.Size(1050, 600))
+        SilaLabChrome.ApplyFormIdentity(Me, "FrmLabTemplateMap", "المختبر | إعداد القوالب", New System.Drawing.Size(1200, 700), New System.Drawing.Size(1050, 600))
         Me.Controls.Add(Me.Body)
         Me.Controls.Add(Me.StatusLabel)
         Me.Controls.Add(Me.Commands)

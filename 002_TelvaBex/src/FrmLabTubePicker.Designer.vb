@@ -34,15 +34,15 @@ Partial Class FrmLabTubePicker
         '
         'HeaderLabel
         '
-        VelratoLabChrome.ConfigureHeader(Me.HeaderLabel, "HeaderLabel", "اختيار العينة")
+        SilaLabChrome.ConfigureHeader(Me.HeaderLabel, "HeaderLabel", "اختيار العينة")
         '
         'DescriptionLabel
         '
-        VelratoLabChrome.ConfigureDescription(Me.DescriptionLabel, "DescriptionLabel", "امسح باركود العينة أو اكتب رقمها، أو اختر الأنبوب من الجدول؛ يُعرض المريض قبل الربط للتأكيد.")
+        SilaLabChrome.ConfigureDescription(Me.DescriptionLabel, "DescriptionLabel", "امسح باركود العينة أو اكتب رقمها، أو اختر الأنبوب من الجدول؛ يُعرض المريض قبل الربط للتأكيد.")
         '
         'Body
         '
-        VelratoLabChrome.ConfigureBody(Me.Body, "Body")
+        SilaLabChrome.ConfigureBody(Me.Body, "Body")
         Me.Body.ColumnCount = 1
         Me.Body.RowCount = 2
         Me.Body.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100.0!))
@@ -51,39 +51,39 @@ Partial Class FrmLabTubePicker
         '
         'CodeEditor
         '
-        VelratoLabChrome.ConfigureEditor(Me.CodeEditor, "CodeEditor", "امسح باركود العينة أو اكتب رقمها ثم Enter")
+        SilaLabChrome.ConfigureEditor(Me.CodeEditor, "CodeEditor", "امسح باركود العينة أو اكتب رقمها ثم Enter")
         Me.CodeEditor.Properties.MaxLength = 50
         Me.CodeEditor.ToolTip = "رقم العينة كما على الملصق (مثل 251013-12) أو الباركود؛ فارغ = الأنبوب المحدد في الجدول"
         '
         'Grid
         '
-        VelratoLabChrome.ConfigureGrid(Me.Grid, Me.View, "Grid", "View", True)
-        VelratoLabChrome.ConfigureFind(Me.View, "ابحث باسم المريض أو التحليل أو رقم الأنبوب...", "SampleCode;SickName;Tests")
-        VelratoLabChrome.AddColumn(Me.View, "SampleCode", "رقم الأنبوب", 110, 95, True)
-        VelratoLabChrome.AddColumn(Me.View, "SickName", "المريض", 200, 140, True)
-        VelratoLabChrome.AddColumn(Me.View, "SickNo", "الملف", 70, 60, True)
-        VelratoLabChrome.AddColumn(Me.View, "Tests", "التحاليل", 260, 160, True)
-        VelratoLabChrome.AddColumn(Me.View, "StatusText", "الحالة", 90, 80, True)
-        Dim collectedColumn As DevExpress.XtraGrid.Columns.GridColumn = VelratoLabChrome.AddColumn(Me.View, "CollectedAt", "وقت الجمع", 120, 105, True)
+        SilaLabChrome.ConfigureGrid(Me.Grid, Me.View, "Grid", "View", True)
+        SilaLabChrome.ConfigureFind(Me.View, "ابحث باسم المريض أو التحليل أو رقم الأنبوب...", "SampleCode;SickName;Tests")
+        SilaLabChrome.AddColumn(Me.View, "SampleCode", "رقم الأنبوب", 110, 95, True)
+        SilaLabChrome.AddColumn(Me.View, "SickName", "المريض", 200, 140, True)
+        SilaLabChrome.AddColumn(Me.View, "SickNo", "الملف", 70, 60, True)
+        SilaLabChrome.AddColumn(Me.View, "Tests", "التحاليل", 260, 160, True)
+        SilaLabChrome.AddColumn(Me.View, "StatusText", "الحالة", 90, 80, True)
+        Dim collectedColumn As DevExpress.XtraGrid.Columns.GridColumn = SilaLabChrome.AddColumn(Me.View, "CollectedAt", "وقت الجمع", 120, 105, True)
         collectedColumn.DisplayFormat.FormatType = DevExpress.Utils.FormatType.DateTime
         collectedColumn.DisplayFormat.FormatString = "yyyy-MM-dd HH:mm"
-        VelratoLabChrome.AddColumn(Me.View, "SuggestedText", "اقتراح", 70, 60, True)
+        SilaLabChrome.AddColumn(Me.View, "SuggestedText", "اقتراح", 70, 60, True)
         Me.Body.Controls.Add(Me.CodeEditor, 0, 0)
         Me.Body.Controls.Add(Me.Grid, 0, 1)
         '
         'Commands
         '
-        VelratoLabChrome.ConfigureRail(Me.Commands, "Commands", System.Windows.Forms.DockStyle.Bottom)
-        VelratoLabChrome.ConfigureCommand(Me.BtnPick, "BtnPick", "اختيار", "ربط الرسالة بهذه العينة (Enter أو نقر مزدوج)", "LinkSvg", resources, 100)
+        SilaLabChrome.ConfigureRail(Me.Commands, "Commands", System.Windows.Forms.DockStyle.Bottom)
+        SilaLabChrome.ConfigureCommand(Me.BtnPick, "BtnPick", "اختيار", "ربط الرسالة بهذه العينة (Enter أو نقر مزدوج)", "LinkSvg", resources, 100)
         Me.Commands.Controls.AddRange(New System.Windows.Forms.Control() {Me.BtnPick})
         '
         'StatusLabel
         '
-        VelratoLabChrome.ConfigureStatus(Me.StatusLabel, "StatusLabel", "اختر الأنبوب الذي سُحبت فيه العينة التي حللها الجهاز.")
+        SilaLabChrome.ConfigureStatus(Me.StatusLabel, "StatusLabel", "اختر الأنبوب الذي سُحبت فيه العينة التي حللها الجهاز.")
         '
         'FrmLabTubePicker
         '
-        VelratoLabChrome.ApplyFormIdentity(Me, "FrmLabTubePicker", "المختبر | اختيار العينة", New System.Drawing.Size(860, 540), New System.Drawing.Size(720, 440))
+        SilaLabChrome.ApplyFormIdentity(Me, "FrmLabTubePicker", "المختبر | اختيار العينة", New System.Drawing.Size(860, 540), New System.Drawing.Size(720, 440))
         Me.KeyPreview = True
         Me.Controls.Add(Me.Body)
         Me.Controls.Add(Me.StatusLabel)

@@ -42,9 +42,9 @@ Public Class FrmLabTubePicker
             Grid.DataSource = view
             If RequestContext IsNot Nothing Then HeaderLabel.Text = "اختيار العينة — أنابيب هذا الطلب"
             If suggested > 0 Then
-                VelratoLabChrome.SetGuidance(StatusLabel, "اقتراح يشبه ما كتبه مشغّل الجهاز «" & SampleHint & "»؛ تحقق من اسم المريض قبل الربط.", LabGuidanceKind.Warning)
+                SilaLabChrome.SetGuidance(StatusLabel, "اقتراح يشبه ما كتبه مشغّل الجهاز «" & SampleHint & "»؛ تحقق من اسم المريض قبل الربط.", LabGuidanceKind.Warning)
             ElseIf table.Rows.Count = 0 Then
-                VelratoLabChrome.SetGuidance(StatusLabel, "لا أنابيب من اليوم أو الأمس في هذا القسم؛ اكتب رقم العينة إن كانت أقدم.", LabGuidanceKind.Warning)
+                SilaLabChrome.SetGuidance(StatusLabel, "لا أنابيب من اليوم أو الأمس في هذا القسم؛ اكتب رقم العينة إن كانت أقدم.", LabGuidanceKind.Warning)
             End If
 
             ' Only a hint that parses as a sample key is prefilled. Free text stays out of the
@@ -56,7 +56,7 @@ Public Class FrmLabTubePicker
             End Select
             CodeEditor.Select()
         Catch ex As Exception
-            VelratoLabChrome.SetGuidance(StatusLabel, "تعذر قراءة الأنابيب: " & ex.Message, LabGuidanceKind.Danger)
+            SilaLabChrome.SetGuidance(StatusLabel, "تعذر قراءة الأنابيب: " & ex.Message, LabGuidanceKind.Danger)
         End Try
     End Sub
 
@@ -80,7 +80,7 @@ Public Class FrmLabTubePicker
             If row IsNot Nothing Then code = Convert.ToString(row("SampleCode"), Globalization.CultureInfo.InvariantCulture)
         End If
         If code.Length = 0 Then
-            VelratoLabChrome.SetGuidance(StatusLabel, "اكتب رقم العينة أو اختر أنبوبًا من الجدول.", LabGuidanceKind.Warning)
+            SilaLabChrome.SetGuidance(StatusLabel, "اكتب رقم العينة أو اختر أنبوبًا من الجدول.", LabGuidanceKind.Warning)
             Return
         End If
         ' The code is set only on this OK path, so after a cancel it stays empty.

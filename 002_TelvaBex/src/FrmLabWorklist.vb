@@ -363,7 +363,7 @@ Partial Public Class FrmLabWorklist
             ' A child editor is open: never reload the grid under it; still
             ' signal the arrival.
             reloadPending = True
-            If BtnSound.Checked Then SilaNotificationSound.PlayRing()
+            If BtnSound.Checked Then VelratoNotificationSound.PlayRing()
             SetGuidance("وصل طلب تحليل جديد من الاستقبال.", "ready")
             Return
         End If
@@ -375,7 +375,7 @@ Partial Public Class FrmLabWorklist
         LoadPage()
         If rows Is Nothing Then Return
         RestoreFocus(bill)
-        If BtnSound.Checked Then SilaNotificationSound.PlayRing()
+        If BtnSound.Checked Then VelratoNotificationSound.PlayRing()
 
         ' The new request is matched by IDNumber against the id the service reported. When the
         ' state, date or search filter hides it, the guidance says so instead.
@@ -1417,18 +1417,18 @@ Partial Public Class FrmLabWorklist
     Friend Shared Function WorklistAccent(ByVal state As String) As Color
         Select Case state
             Case StateApproved
-                Return SilaWorkspaceThemeHelper.SuccessColor
+                Return VelratoWorkspaceThemeHelper.SuccessColor
             Case StateRejected
-                Return SilaWorkspaceThemeHelper.DangerColor
+                Return VelratoWorkspaceThemeHelper.DangerColor
             Case Else
-                Return SilaWorkspaceThemeHelper.WarningColor
+                Return VelratoWorkspaceThemeHelper.WarningColor
         End Select
     End Function
 
     Friend Shared Function RowTint(ByVal accent As Color) As Color
         ' The blend factor is 0.35 on a dark theme and 0.18 otherwise. The legend uses this same
         ' function, so its swatches match the row tints.
-        Return SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor, accent, If(SilaWorkspaceThemeHelper.IsDarkTheme, 0.35F, 0.18F))
+        Return VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, accent, If(VelratoWorkspaceThemeHelper.IsDarkTheme, 0.35F, 0.18F))
     End Function
 
     Private Sub RowStyle(sender As Object, e As DevExpress.XtraGrid.Views.Grid.RowStyleEventArgs) Handles View.RowStyle
@@ -1467,7 +1467,7 @@ Partial Public Class FrmLabWorklist
             Dim state As String = RequestState(row)
             If state <> StateUnderProcess Then
                 Dim accent As Color = WorklistAccent(state)
-                e.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetAccentTextColor(RowTint(accent), accent)
+                e.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetAccentTextColor(RowTint(accent), accent)
                 e.Appearance.Options.UseForeColor = True
             End If
         End If

@@ -19,27 +19,27 @@ Partial Public Class FrmLogin
             ' Reset first so an early return or an exception never leaves a stale True from an
             ' earlier login.
             IsUpdated = False
-            SilaStartupDatabaseVersionPolicy.BeginLogin()
+            VelratoStartupDatabaseVersionPolicy.BeginLogin()
             Dim migrationRequest As New SilaItemMasterMigrationStartupRequest With {
                 .ConnectionString = BuildItemMasterMigrationConnectionString(),
                 .ApplicationVersion = TelvaBexVersion,
                 .AppliedUser = OBJ.ToDec(User),
                 .UpdateScriptPath = IO.Path.Combine(Application.StartupPath, "AlterSQLTelvaBexTables.sql"),
-                .EnableDestructiveItemMasterMigration = SilaItemMasterStartupCompatibilityGate.IsEnabledForDatabase(DataBaseName),
+                .EnableDestructiveItemMasterMigration = VelratoItemMasterStartupCompatibilityGate.IsEnabledForDatabase(DataBaseName),
                 .LockTimeoutMilliseconds = 15000
             }
             Dim dbVer As String = ""
             ' A database newer than this build is never migrated. The login goes on with
             ' AlreadyApplied plus DatabaseNewerThanApplication, and the remembered schema state is
             ' dropped so the next login checks the version again.
-            If SilaStartupDatabaseVersionPolicy.TryReadNewerDatabaseVersion(migrationRequest.ConnectionString, migrationRequest.ApplicationVersion, dbVer) Then
-                SilaStartupDatabaseVersionPolicy.QueueNotice(dbVer)
-                SilaStartupSchemaGate.Forget(migrationRequest.ConnectionString)
+            If VelratoStartupDatabaseVersionPolicy.TryReadNewerDatabaseVersion(migrationRequest.ConnectionString, migrationRequest.ApplicationVersion, dbVer) Then
+                VelratoStartupDatabaseVersionPolicy.QueueNotice(dbVer)
+                VelratoStartupSchemaGate.Forget(migrationRequest.ConnectionString)
                 Dim diagnosticCode = "STARTUP_NEWER_DATABASE_SKIPPED_" & dbVer
-                TelvaBex.SilaStartupCoordinator.AppendStartupLog(diagnosticCode)
+                TelvaBex.VelratoStartupCoordinator.AppendStartupLog(diagnosticCode)
                 Return New SilaItemMasterMigrationStartupResult With {
                     .Status = SilaItemMasterMigrationStartupStatus.AlreadyApplied,
-                    .UserMessage = SilaStartupDatabaseVersionPolicy.NoticeText(dbVer),
+                    .UserMessage = VelratoStartupDatabaseVersionPolicy.NoticeText(dbVer),
                     .Diagnostic = diagnosticCode,
                     .DatabaseVersion = dbVer,
                     .DatabaseNewerThanApplication = True
@@ -50,7 +50,7 @@ Partial Public Class FrmLogin
             End If
             ' A remembered match skips EnsureMigrated entirely. The login's pooled connection
             ' string is passed so the check can reuse the connection that is already open.
-            If SilaStartupSchemaGate.TryGetRemembered(migrationRequest.ConnectionString, LoginPooledConnectionString(migrationRequest.ConnectionString)) Then
+            If VelratoStartupSchemaGate.TryGetRemembered(migrationRequest.ConnectionString, LoginPooledConnectionString(migrationRequest.ConnectionString)) Then
                 Return New SilaItemMasterMigrationStartupResult With {
                     .Status = SilaItemMasterMigrationStartupStatus.AlreadyApplied,
                     .UserMessage = "قاعدة البيانات محدثة."
@@ -69,9 +69,9 @@ Partial Public Class FrmLogin
             ' Only AlreadyApplied is remembered. A just-applied update or a failure clears the
             ' entry, so the next call runs EnsureMigrated again.
             If result.Status = SilaItemMasterMigrationStartupStatus.AlreadyApplied Then
-                SilaStartupSchemaGate.Remember(migrationRequest.ConnectionString)
+                VelratoStartupSchemaGate.Remember(migrationRequest.ConnectionString)
             Else
-                SilaStartupSchemaGate.Forget(migrationRequest.ConnectionString)
+                VelratoStartupSchemaGate.Forget(migrationRequest.ConnectionString)
             End If
             ' True only when this call applied an update. A database that was already current
             ' leaves it False.
@@ -149,7 +149,7 @@ Partial Public Class FrmLogin
             },
             .ReleaseManifestPath = "",
             .BackupPathProvider = AddressOf PrepareItemMasterMigrationBackupPath,
-            .ClearReadCaches = AddressOf TelvaBex.SilaReadOnlyDataLoader.ClearSessionCache,
+            .ClearReadCaches = AddressOf TelvaBex.VelratoReadOnlyDataLoader.ClearSessionCache,
             .DiagnosticLogPathProvider = Function()
                                              Return IO.Path.Combine(
                                                  Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData),
@@ -163,7 +163,7 @@ Partial Public Class FrmLogin
     Private Function PrepareItemMasterMigrationBackupPath(request As SilaItemMasterMigrationStartupRequest) As VelratoItemMasterBackupPathResult
         Dim backupPath As String = ""
         Dim diagnostic As String = ""
-        If SilaBackupFolderService.BuildBestEffortMigrationBackupPath("_BeforeDatabaseUpdate_", backupPath, diagnostic) Then
+        If VelratoBackupFolderService.BuildBestEffortMigrationBackupPath("_BeforeDatabaseUpdate_", backupPath, diagnostic) Then
             Return New VelratoItemMasterBackupPathResult() With {.Succeeded = True, .BackupPath = backupPath}
         End If
         ' A backup folder failure returns an empty user message and keeps only the diagnostic.
@@ -178,8 +178,8 @@ Partial Public Class FrmLogin
         ZaldaTorAgent.StartLoginDiagnostics()
         ' A Nothing result is still reported, using a fixed diagnostic code.
         Dim diagnostic As String = If(result Is Nothing, "STARTUP_MIGRATION_RESULT_MISSING", result.Diagnostic)
-        Trace.TraceWarning("SILA_STARTUP_MIGRATION_DEFERRED " & TelvaBex.SilaItemMasterDiagnosticSanitizer.ForLocalLog(diagnostic))
-        Dim userMessage = TelvaBex.SilaFailureDiagnostics.CustomerMessage(result?.UserMessage, "لم يكتمل تحديث قاعدة بيانات الشركة. الرجاء إكمال التحديث قبل تشغيل النظام.")
+        Trace.TraceWarning("SILA_STARTUP_MIGRATION_DEFERRED " & TelvaBex.VelratoItemMasterDiagnosticSanitizer.ForLocalLog(diagnostic))
+        Dim userMessage = TelvaBex.VelratoFailureDiagnostics.CustomerMessage(result?.UserMessage, "لم يكتمل تحديث قاعدة بيانات الشركة. الرجاء إكمال التحديث قبل تشغيل النظام.")
         ' Repeats the fallback in case CustomerMessage returns blank text.
         If String.IsNullOrWhiteSpace(userMessage) Then userMessage = "لم يكتمل تحديث قاعدة بيانات الشركة. الرجاء إكمال التحديث قبل تشغيل النظام."
         TelvaBex.FrmSilaErrorDetails.ShowFailure(userMessage, result?.FailureException, "Startup.DatabaseUpdate", Me, diagnostic)
@@ -210,7 +210,7 @@ Partial Public Class FrmLogin
         If LoadLoginDataTable("SELECT TOP(1) * FROM TblProgSetting", "Login.TblProgSetting.Exists", False).Rows.Count = 0 Then
             Dim sql As String = "INSERT [dbo].[TblProgSetting] ( [VerNumber], [ProgLogOut], [AllowLocalUpdate], [EndSession], [AdminNote], [StopAutoClose], [CodePrinter], [ChFatoraBarcode], [PrintAfterSave]) VALUES ( N'0', 0, 0, 0, NULL, 0, NULL, 0, " & 0.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")"
             OBJ.SqlCommand(sql)
-            SilaReadOnlyDataLoader.ClearSessionCache()
+            VelratoReadOnlyDataLoader.ClearSessionCache()
         End If
         Dim progSettingWhere As String = " WHERE ISNULL(ProgGroupNo,0)=0"
         Dim progSettingCacheKey As String = "Login.TblProgSetting.Global"
@@ -266,7 +266,7 @@ Partial Public Class FrmLogin
                 ' cache is cleared either way.
                 ERR = OBJ.SqlCommand(sql)
                 If ERR <> "" Then XtraMessageBox.Show("توجد مشكلة في إضافة دليل الحسابات", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                SilaReadOnlyDataLoader.ClearSessionCache()
+                VelratoReadOnlyDataLoader.ClearSessionCache()
             End If
 
             TreeDt = LoadLoginDataTable("SELECT * FROM TblTreeStatic", "Login.TblTreeStatic.All", True)

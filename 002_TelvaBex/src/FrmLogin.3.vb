@@ -592,7 +592,7 @@ Partial Public Class FrmLogin
         ERR = OBJ.SqlCommand(SqlAddNew, True)
         ' The session cache is cleared last, after every data and schema change in this method,
         ' whatever the index script returned.
-        SilaReadOnlyDataLoader.ClearSessionCache()
+        VelratoReadOnlyDataLoader.ClearSessionCache()
     End Sub
 
 End Class

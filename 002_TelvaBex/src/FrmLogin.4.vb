@@ -81,7 +81,7 @@ Partial Public Class FrmLogin
 
                 ' When the migration decision says stop, the form is restored before the failure
                 ' is shown, so the user ends up back at the password box.
-                If Not VelratoItemMasterStartupDecision.ShouldContinue(MigrationResult) Then
+                If Not SilaItemMasterStartupDecision.ShouldContinue(MigrationResult) Then
                     RestoreAtomicLoginAfterFailure()
                     ShowStartupMigrationFailure(MigrationResult)
                     Exit Sub
@@ -116,7 +116,7 @@ Partial Public Class FrmLogin
 
                 ' إصلاحات البيانات الأصلية التي قد تعتمد على مشاريع أحدث من الشيفرة بعد الترقية
                 If Not newerDatabase Then
-                    VelratoLegacyArabicMetadataRepair.TryRepair(
+                    SilaLegacyArabicMetadataRepair.TryRepair(
                         LoginPooledConnectionString(
                             BuildItemMasterMigrationConnectionString()))
 
@@ -259,7 +259,7 @@ Partial Public Class FrmLogin
             End Try
 
             ' Declining the branch choice returns the user to the login form.
-            If Not VelratoBranchSession.ChooseAfterLogin(Nothing) Then
+            If Not SilaBranchSession.ChooseAfterLogin(Nothing) Then
                 RestoreAtomicLoginAfterFailure()
                 Exit Sub
             End If
@@ -267,7 +267,7 @@ Partial Public Class FrmLogin
             ClaimSingleUserSession()
             Try
                 VelratoDocumentClassificationRuntime.StartAuthenticated()
-            Catch ex As VelratoClassificationAccessException
+            Catch ex As SilaClassificationAccessException
                 RestoreAtomicLoginAfterFailure()
                 XtraMessageBox.Show(ex.Message, "سرية المستندات",
                                     MessageBoxButtons.OK,
@@ -290,7 +290,7 @@ Partial Public Class FrmLogin
                VelratoBranchMigration.PcReturnInBackground(OBJ.SQLconn.ConnectionString)
 
             If Not VelratoBranchMode.IsBranchDatabase Then _
-               VelratoOfflineDesk.RefreshAfterOnlineLogin(
+               SilaOfflineDesk.RefreshAfterOnlineLogin(
                   OBJ.ToDec(User),
                   UserCaption,
                   UserPass.Text,

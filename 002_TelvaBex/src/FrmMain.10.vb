@@ -278,7 +278,7 @@ Partial Public Class FrmMain
             Exit Sub
         End If
 
-        Dim workspaceSurfaceColor As Color = SilaWorkspaceThemeHelper.ControlColor
+        Dim workspaceSurfaceColor As Color = VelratoWorkspaceThemeHelper.ControlColor
         ' Skips reassigning when the colour and its use flag are already set.
         If XtraTabbedMdiManager1.Appearance.BackColor = workspaceSurfaceColor AndAlso
            XtraTabbedMdiManager1.Appearance.Options.UseBackColor Then

@@ -438,7 +438,7 @@ Partial Public Class FrmMain
     ''' </summary>
     Friend Sub CancelWorkspacePendingOperations()
         StopWorkspaceCommandAdoption()
-        VelratoWorkspaceActiveLoadScheduler.CancelAll()
+        SilaWorkspaceActiveLoadScheduler.CancelAll()
         VelratoWorkspacePerformanceTrace.StopUiMonitoring()
 
         For Each frm In _workspaceModuleForms.ToArray()

@@ -89,7 +89,7 @@ Partial Public Class FrmMain
             Dim ownerDefinition = GetWorkspaceModuleDefinition(ownerRoot)
             ' The analytics cache is keyed by module key, falling back to the owner's full type
             ' name when the definition has no key.
-            VelratoWorkspaceAnalyticsSnapshotCache.InvalidateModule(If(ownerDefinition IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(ownerDefinition.Key), ownerDefinition.Key, ownerRoot.GetType().FullName))
+            SilaWorkspaceAnalyticsSnapshotCache.InvalidateModule(If(ownerDefinition IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(ownerDefinition.Key), ownerDefinition.Key, ownerRoot.GetType().FullName))
         End If
     End Sub
 
@@ -490,7 +490,7 @@ Partial Public Class FrmMain
         Dim route = storedShortcut.Route
         If route.TargetKind = SilaWorkspaceShortcutTargetKind.ModuleApplication Then Return Nothing
 
-        If route.TargetKind <> SilaWorkspaceShortcutTargetKind.DocumentBook AndAlso Not storedShortcut.IsGroupShortcut AndAlso VelratoWorkspaceDocumentCommandResolver.IsBookCommand(route.SourceCommandName) Then
+        If route.TargetKind <> SilaWorkspaceShortcutTargetKind.DocumentBook AndAlso Not storedShortcut.IsGroupShortcut AndAlso SilaWorkspaceDocumentCommandResolver.IsBookCommand(route.SourceCommandName) Then
             Return Nothing
         End If
 

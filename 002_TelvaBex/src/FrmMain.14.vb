@@ -54,7 +54,7 @@ Partial Public Class FrmMain
             Where(Function(command) command IsNot Nothing AndAlso
                                    (command.Route?.DocumentType = documentType OrElse
                                     command.BaseDocumentType = documentType)).
-            OrderByDescending(Function(command) VelratoWorkspaceDocumentCommandResolver.IsBookCommand(WorkspaceCommandName(command))).
+            OrderByDescending(Function(command) SilaWorkspaceDocumentCommandResolver.IsBookCommand(WorkspaceCommandName(command))).
             FirstOrDefault()
     End Function
 
@@ -191,7 +191,7 @@ Partial Public Class FrmMain
             .RibbonStyle = If(commandDefinition Is Nothing, sourceItem.RibbonStyle, commandDefinition.RibbonStyle),
             .Allowed = permission.DisplayAllowed,
             .Enabled = permission.ExecuteAllowed AndAlso If(commandDefinition Is Nothing, GetItemBaseline(sourceItem), commandDefinition.Enabled),
-            .BaseDocumentType = VelratoWorkspaceDocumentCommandResolver.ResolveDocumentType(
+            .BaseDocumentType = SilaWorkspaceDocumentCommandResolver.ResolveDocumentType(
                 sourceItem.Name,
                 TryCast(sourceItem.Tag, VelratoWorkspaceDocumentCommandInfo),
                 route.DocumentType),
@@ -352,7 +352,7 @@ Partial Public Class FrmMain
         BarWorkspaceShortcut.ImageOptions.Image = Nothing
         BarWorkspaceShortcut.ImageOptions.LargeImage = Nothing
         BarWorkspaceShortcut.ImageOptions.SvgImage =
-            If(BarWorkspaceShortcut.Checked, VelratoWorkspaceShortcutIcons.StarPinned, VelratoWorkspaceShortcutIcons.Star)
+            If(BarWorkspaceShortcut.Checked, SilaWorkspaceShortcutIcons.StarPinned, SilaWorkspaceShortcutIcons.Star)
     End Sub
 
     ''' <summary>
@@ -468,7 +468,7 @@ Partial Public Class FrmMain
         ElseIf moduleDefinition.Key = "RibbonPageCRM" Then
             Dim crmAuthorization = RefreshWorkspaceAuthorization(moduleDefinition)
             If crmAuthorization IsNot Nothing AndAlso crmAuthorization.ModuleAllowed Then
-                VelratoCrmDesktop.Open(Me)
+                SilaCrmDesktop.Open(Me)
             End If
             Return
         ElseIf TryActivateWorkspaceModule(moduleDefinition.Key) Then

@@ -276,7 +276,7 @@ Partial Public Class FrmMain
         ' The form is attached and centered before Show, so it first appears over the owner
         ' window.
         AttachWorkspaceFloatingForm(frm, ownerForm)
-        SilaFormPlacement.CenterOnOwner(frm, ownerForm, False)
+        VelratoFormPlacement.CenterOnOwner(frm, ownerForm, False)
         ' Showing with an owner keeps the card above the dashboard that requested it.
         frm.Show(ownerForm)
         ' Bringing to front and activating after Show gives the new window focus over the owner.
@@ -318,7 +318,7 @@ Partial Public Class FrmMain
             .InitialPeriodTo = If(selectedPeriod Is Nothing, CType(Nothing, Date?), New Date?(selectedPeriod.ToDate.Date))
         }
         AttachWorkspaceFloatingForm(frm, ownerForm)
-        SilaFormPlacement.CenterOnOwner(frm, ownerForm, False)
+        VelratoFormPlacement.CenterOnOwner(frm, ownerForm, False)
         frm.Show(ownerForm)
         frm.BringToFront()
         frm.Activate()
@@ -351,7 +351,7 @@ Partial Public Class FrmMain
             .InitialPeriodTo = If(selectedPeriod Is Nothing, CType(Nothing, Date?), New Date?(selectedPeriod.ToDate.Date))
         }
         AttachWorkspaceFloatingForm(frm, ownerForm)
-        SilaFormPlacement.CenterOnOwner(frm, ownerForm, False)
+        VelratoFormPlacement.CenterOnOwner(frm, ownerForm, False)
         frm.Show(ownerForm)
         frm.BringToFront()
         frm.Activate()

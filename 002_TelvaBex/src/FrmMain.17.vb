@@ -94,13 +94,13 @@ Partial Public Class FrmMain
     Public Function DB_BackUp() As String
         ' An empty string covers both a disabled automatic backup and a failed one. Only the
         ' failure is traced.
-        If SilaBackupFolderService.IsAutomaticBackupDisabled() Then
+        If VelratoBackupFolderService.IsAutomaticBackupDisabled() Then
             Return ""
         End If
 
         Dim backupPath As String = ""
         Dim backupError As String = ""
-        If SilaBackupFolderService.CreateDatabaseBackup("_", backupPath, backupError, Nothing, False) Then
+        If VelratoBackupFolderService.CreateDatabaseBackup("_", backupPath, backupError, Nothing, False) Then
             Return backupPath
         End If
 
@@ -255,7 +255,7 @@ Partial Public Class FrmMain
     End Function
 
     Private Function PermissionLicenseAllowed(permissionName As String, Optional showMessage As Boolean = False) As Boolean
-        Return SilaModuleAccessService.PermissionLicenseAllowed(permissionName, showMessage)
+        Return VelratoModuleAccessService.PermissionLicenseAllowed(permissionName, showMessage)
     End Function
 
     Private Function FixedAssetUserPermissionAllowed(permissionName As String, Optional showMessage As Boolean = False) As Boolean
@@ -468,7 +468,7 @@ Partial Public Class FrmMain
         If String.Equals(permissionName, "BarLogout", StringComparison.OrdinalIgnoreCase) Then
             Return True
         End If
-        If SilaWorkspaceEffectiveAccessPolicy.IsAdministrator(SilaWorkspaceAuthorizationService.CurrentUserNumber()) Then
+        If SilaWorkspaceEffectiveAccessPolicy.IsAdministrator(VelratoWorkspaceAuthorizationService.CurrentUserNumber()) Then
             Return True
         End If
 
@@ -499,7 +499,7 @@ Partial Public Class FrmMain
         End If
         ' CRM navigation ignores the user's field and depends only on whether the CRM desktop is
         ' available. Both special cases are checked before the blank-name check.
-        If SilaModuleAccessService.IsCrmNavigation(permissionName) Then
+        If VelratoModuleAccessService.IsCrmNavigation(permissionName) Then
             Return SilaCrmDesktop.Available()
         End If
         If String.IsNullOrWhiteSpace(permissionName) Then
@@ -509,7 +509,7 @@ Partial Public Class FrmMain
     End Function
 
     Private Sub BeginSecurityMemo()
-        If SilaStartupPerformanceSwitches.CatalogOnce Then
+        If VelratoStartupPerformanceSwitches.CatalogOnce Then
             _securityColumnMemo = New Dictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase)
         End If
         BeginReportStudioDenialMemo()
@@ -532,7 +532,7 @@ Partial Public Class FrmMain
     Private Shared Function BeginLicensePermissionPass() As Boolean
         ' Returns whether a pass was begun. The caller must hand this back to
         ' EndLicensePermissionPass so begin and end stay paired.
-        If Not SilaStartupPerformanceSwitches.CatalogOnce Then Return False
+        If Not VelratoStartupPerformanceSwitches.CatalogOnce Then Return False
         SilaActivationRuntime.BeginScopedPermissionPass()
         Return True
     End Function
@@ -551,7 +551,7 @@ Partial Public Class FrmMain
     End Function
 
     Private Function IsRuntimeVisiblePage(pageName As String) As Boolean
-        Return SilaModuleAccessService.IsRuntimeVisibleRibbonPage(pageName)
+        Return VelratoModuleAccessService.IsRuntimeVisibleRibbonPage(pageName)
     End Function
 
     Private Function GetGroupBaseline(group As RibbonPageGroup) As Boolean
@@ -576,19 +576,19 @@ Partial Public Class FrmMain
     End Function
 
     Private Function RibbonPermissionAvailable(permissionName As String) As Boolean
-        Return SilaModuleAccessService.PermissionAvailable(permissionName)
+        Return VelratoModuleAccessService.PermissionAvailable(permissionName)
     End Function
 
     Private Function PermissionScopeAllowed(scopeTag As String) As Boolean
-        Return SilaModuleAccessService.ScopeAvailable(scopeTag)
+        Return VelratoModuleAccessService.ScopeAvailable(scopeTag)
     End Function
 
     Private Function SystemTypeAllowsPermission(permissionName As String) As Boolean
-        Return SilaModuleAccessService.SystemTypeAllowsPermission(permissionName)
+        Return VelratoModuleAccessService.SystemTypeAllowsPermission(permissionName)
     End Function
 
     Private Function RibbonPermissionScope(permissionName As String) As String
-        Return SilaModuleAccessService.PermissionScope(permissionName)
+        Return VelratoModuleAccessService.PermissionScope(permissionName)
     End Function
 
     Private Function GetProgValue(columnName As String) As Object

@@ -256,7 +256,7 @@ Partial Public Class FrmMain
     Private Sub ApplyBranchSwitchGate()
         ' Branch switching needs both an active branch session and permission to switch at this
         ' moment.
-        If Not VelratoBranchSession.Active() OrElse Not VelratoBranchSession.CanSwitchNow() Then
+        If Not SilaBranchSession.Active() OrElse Not SilaBranchSession.CanSwitchNow() Then
             BarSwitchBranch.Visibility = BarItemVisibility.Never
             BarSwitchBranch.Enabled = False
         End If
@@ -369,7 +369,7 @@ Partial Public Class FrmMain
             ThemeHandlerAttached = True
         End If
 
-        VelratoScreenLayoutMenuHelper.Start()
+        SilaScreenLayoutMenuHelper.Start()
         VelratoWorkspacePerformanceTrace.SetMainFormForMonitoring(Me)
 
         ' In the Uninitialized state, Load only starts the layout menu helper and monitoring.
@@ -413,9 +413,9 @@ Partial Public Class FrmMain
                         End If
 
                         Dim identityCacheError As String = ""
-                        If Not VelratoDatabaseSchemaUpdateService.EnsureIdentityCacheOff(OBJ.SQLconn.ConnectionString, identityCacheError) AndAlso
+                        If Not SilaDatabaseSchemaUpdateService.EnsureIdentityCacheOff(OBJ.SQLconn.ConnectionString, identityCacheError) AndAlso
                            identityCacheError.Trim() <> "" AndAlso
-                           Not VelratoDatabaseSchemaUpdateService.IsIgnorableIdentityCacheError(identityCacheError) Then
+                           Not SilaDatabaseSchemaUpdateService.IsIgnorableIdentityCacheError(identityCacheError) Then
                             XtraMessageBox.Show(identityCacheError, "Identity Cache", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         End If
 

@@ -37,7 +37,7 @@ Partial Public Class FrmMain
             EnsureWorkspaceSessionPrepared()
         Else
             SilaWorkspaceActiveLoadScheduler.CancelAll()
-            If SilaWorkspacePerformanceOptions.EnablePerformanceTrace Then
+            If VelratoWorkspacePerformanceOptions.EnablePerformanceTrace Then
                 SilaWorkspacePerformanceTrace.StartUiMonitoring(Me)
             Else
                 SilaWorkspacePerformanceTrace.StopUiMonitoring()
@@ -46,11 +46,11 @@ Partial Public Class FrmMain
     End Sub
 
     Friend Sub PrepareForAtomicDisplay()
-        ApplyAuthenticatedShell(SilaMainShellModeResolver.Resolve())
+        ApplyAuthenticatedShell(VelratoMainShellModeResolver.Resolve())
     End Sub
 
     Friend Sub ReloadAuthenticatedSession()
-        ApplyAuthenticatedShell(SilaMainShellModeResolver.Resolve())
+        ApplyAuthenticatedShell(VelratoMainShellModeResolver.Resolve())
     End Sub
 
     Public Sub PrepareForReauthentication()
@@ -72,7 +72,7 @@ Partial Public Class FrmMain
         FixedAssetAutoDepreciationChecked = False
         ShiftExitPromptHandled = False
         VelratoSessionContext.Clear()
-        SilaWorkspaceAuthorizationService.InvalidateDataScopeCache()
+        VelratoWorkspaceAuthorizationService.InvalidateDataScopeCache()
         SilaBranchSession.Reset()
         InvalidateWorkspaceShortcutSession()
         RestoreWorkspaceLiteRibbonProjection(True)
@@ -81,8 +81,8 @@ Partial Public Class FrmMain
         _workspaceCatalogBuildStamp = Nothing
         _privatePresentationFingerprint = Nothing
         _workspaceLiteActiveModuleKey = String.Empty
-        SilaWorkspaceReferenceCache.Invalidate()
-        SilaReadOnlyDataLoader.ClearSessionCache()
+        VelratoWorkspaceReferenceCache.Invalidate()
+        VelratoReadOnlyDataLoader.ClearSessionCache()
         PreparePreLoginShell()
     End Sub
 
@@ -210,7 +210,7 @@ Partial Public Class FrmMain
         ' Query item.
         If IsNothing(UserDr) AndAlso OBJ.ToDec(User, Nothing) <> 0 Then Throw New InvalidOperationException("User settings are not loaded.")
 
-        PrepareAuthenticatedRibbon(If(resolvedMode, SilaMainShellModeResolver.Resolve()))
+        PrepareAuthenticatedRibbon(If(resolvedMode, VelratoMainShellModeResolver.Resolve()))
 
         ' Quick Query
         BarQuery.Visibility = If(OBJ.ToDec(User, Nothing) = 0, DevExpress.XtraBars.BarItemVisibility.Always, BarQuery.Visibility)
@@ -238,7 +238,7 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub ShowNewerDatabaseNotice()
-        Dim Notice = SilaStartupDatabaseVersionPolicy.ConsumeNotice()
+        Dim Notice = VelratoStartupDatabaseVersionPolicy.ConsumeNotice()
         If Notice <> "" Then
             If _newerDatabaseAlert Is Nothing Then
                 ' The alert is created once and reused, so the click handler is attached only
@@ -293,9 +293,9 @@ Partial Public Class FrmMain
         End If
         ' The handler is removed first so that repeated enabling never subscribes it twice.
         ' RemoveHandler is a no-op when the handler is not attached.
-        RemoveHandler SilaReadOnlyDataLoader.BackgroundCancellationCompleted, AddressOf WorkspaceReadCancellationCompleted
+        RemoveHandler VelratoReadOnlyDataLoader.BackgroundCancellationCompleted, AddressOf WorkspaceReadCancellationCompleted
         If enabled AndAlso UseSilaWorkspace Then
-            AddHandler SilaReadOnlyDataLoader.BackgroundCancellationCompleted, AddressOf WorkspaceReadCancellationCompleted
+            AddHandler VelratoReadOnlyDataLoader.BackgroundCancellationCompleted, AddressOf WorkspaceReadCancellationCompleted
         End If
         ' The version changes on every call, whether services are being enabled or disabled, so
         ' anything that compares against it sees a new value each time.
@@ -316,7 +316,7 @@ Partial Public Class FrmMain
         _sessionPollStartUtc = DateTime.UtcNow
         Dim DeskSlimmingAppliance = False
         Try
-            If OBJ IsNot Nothing AndAlso OBJ.SQLconn IsNot Nothing Then DeskSlimmingAppliance = SilaServiceJobClient.DeskSlimmingCachedOn(OBJ.SQLconn.ConnectionString)
+            If OBJ IsNot Nothing AndAlso OBJ.SQLconn IsNot Nothing Then DeskSlimmingAppliance = VelratoServiceJobClient.DeskSlimmingCachedOn(OBJ.SQLconn.ConnectionString)
         Catch
         End Try
         ' The 30-second idle delay applies when online or when the desk slimming setting is on. A
@@ -335,9 +335,9 @@ Partial Public Class FrmMain
         If Not enabled Then
             ' A lost company link uses the asynchronous stop path.
             If SilaCompanyLinkState.IsLost Then
-                SilaWhatsAppApplicationWorkerHost.StopForLostLinkAsync()
+                VelratoWhatsAppApplicationWorkerHost.StopForLostLinkAsync()
             Else
-                SilaWhatsAppApplicationWorkerHost.Stop()
+                VelratoWhatsAppApplicationWorkerHost.Stop()
             End If
         End If
         If Not enabled Then
@@ -372,7 +372,7 @@ Partial Public Class FrmMain
         Dim startupSessionKey = VelratoSessionContext.Current.CacheKey
         BeginInvoke(New Action(
             Sub()
-                Task.Delay(TimeSpan.FromSeconds(SilaWorkspacePerformanceOptions.DeferredStartupDelaySeconds)).ContinueWith(
+                Task.Delay(TimeSpan.FromSeconds(VelratoWorkspacePerformanceOptions.DeferredStartupDelaySeconds)).ContinueWith(
                     Sub(scheduled)
                         ' The continuation runs on the UI synchronization context.
                         If scheduled.IsFaulted OrElse scheduled.IsCanceled OrElse IsDisposed OrElse Not String.Equals(VelratoSessionContext.Current.CacheKey, startupSessionKey, StringComparison.Ordinal) OrElse CType(IsHandleCreated, Boolean?) <> True Then Return
@@ -382,7 +382,7 @@ Partial Public Class FrmMain
                                 ScheduleDeferredStartupWork()
                                 ' The residency pass runs only when the configured pass count is
                                 ' positive.
-                                If SilaWorkspacePerformanceOptions.SidebarInitialResidencyPasses > 0 Then
+                                If VelratoWorkspacePerformanceOptions.SidebarInitialResidencyPasses > 0 Then
                                     _sidebarLastResidencyFingerprint = ViewModuleFingerprint()
                                     Skip_Sidebar = SilaWorkspaceSidebarViewmodule.ApplyNavigationDrivenResidency( _
                                         workspaceHome, TelvaBexModule.OBJ.SQLconn.ConnectionString, _
@@ -398,14 +398,14 @@ Partial Public Class FrmMain
     Private Sub FrmMain_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         ' This is set first so the final-exit request is recorded before any shutdown step can
         ' throw.
-        SilaStartupCoordinator.IsFinalExitRequested = True
+        VelratoStartupCoordinator.IsFinalExitRequested = True
         ReleaseTrayLease()
         Try
             ResidentTrayIcon.Visible = False
         Catch
         End Try
         If My.Settings.IsMainServer OrElse SilaResidentServiceHost.OnlineCompanyNeedsStop Then SilaResidentServiceHost.StopCompanyServices()
-        SilaWhatsAppApplicationWorkerHost.Stop()
+        VelratoWhatsAppApplicationWorkerHost.Stop()
         Try
             ' This runs only for a local (not online) connection, and any failure is ignored
             ' during exit.
@@ -418,8 +418,8 @@ Partial Public Class FrmMain
         Try
             ' The async warm-up is not awaited, so only exceptions thrown synchronously reach this
             ' Catch.
-            SilaInvoiceStartupCache.WarmUpMainInvoiceDataAsync(Threading.CancellationToken.None)
-            SilaInvoiceSidePanelPreferences.WarmFromDatabase(TelvaBexModule.OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(User, Nothing)))
+            VelratoInvoiceStartupCache.WarmUpMainInvoiceDataAsync(Threading.CancellationToken.None)
+            VelratoInvoiceSidePanelPreferences.WarmFromDatabase(TelvaBexModule.OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(User, Nothing)))
         Catch
         End Try
     End Sub
@@ -442,7 +442,7 @@ Partial Public Class FrmMain
     End Function
 
     Public Sub RefreshMainShellModeFromSettings(Optional ByVal ApplyShell As Boolean = True)
-        Dim newUseSilaWorkspace As Boolean = SilaMainShellModeResolver.IsWorkspaceEnabled()
+        Dim newUseSilaWorkspace As Boolean = VelratoMainShellModeResolver.IsWorkspaceEnabled()
         ' A mode change is deferred while private shell documents are open. Module security is
         ' still reapplied, and the pending flag records the deferred change.
         If ApplyShell AndAlso newUseSilaWorkspace <> UseSilaWorkspace AndAlso HasOpenPrivateShellDocuments() Then

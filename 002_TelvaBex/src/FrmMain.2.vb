@@ -53,7 +53,7 @@ Partial Public Class FrmMain
             _cloudSwitchItem.Enabled = Not _cloudSwitchBusy AndAlso
                 AuthenticatedSessionInitialized AndAlso
                 TelvaBexModule.OBJ.ToDec(TelvaBexModule.User, Nothing) <> 0 AndAlso
-                Not SilaStartupCoordinator.IsCoordinatedStartup
+                Not VelratoStartupCoordinator.IsCoordinatedStartup
             TxtServerName.Visibility = If(SilaCloudRuntime.IsOnline, BarItemVisibility.Never, BarItemVisibility.Always)
             TxtDataBaseName.Visibility = If(SilaCloudRuntime.IsOnline, BarItemVisibility.Never, BarItemVisibility.Always)
             BarStaticItem5.Visibility = If(SilaCloudRuntime.IsOnline, BarItemVisibility.Never, BarItemVisibility.Always)
@@ -76,7 +76,7 @@ Partial Public Class FrmMain
     End Sub
     Private Sub OfflineWorkAttach()
         Try
-            SilaOfflineShell.Attach(New SilaOfflineHost With {
+            VelratoOfflineShell.Attach(New VelratoOfflineHost With {
                 .Owner = Me,
                 .IsConnected = Function() _connectionHealthFailures = 0
                 })
@@ -89,13 +89,13 @@ Partial Public Class FrmMain
             ' A window already running on a branch database never passes probe results to the
             ' offline shell.
             If SilaBranchMode.IsBranchDatabase Then Return
-            SilaOfflineShell.OnProbe(ok)
+            VelratoOfflineShell.OnProbe(ok)
         Catch ex As Exception
             Trace.WriteLine("Offline work probe hook failed: " & ex.GetType().Name)
         End Try
     End Sub
     Private Function BranchCompanyKey() As String
-        Dim local = SilaConnectionSettings.LocalCopy
+        Dim local = VelratoConnectionSettings.LocalCopy
         Return If(local Is Nothing, Convert.ToString(DataBaseName), local.CompanyDatabase)
     End Function
     Private Sub EnsureBranchItems()
@@ -120,7 +120,7 @@ Partial Public Class FrmMain
             Me.BeginInvoke(CType(Sub()
                                      ' Check again on the UI thread, because the form may have
                                      ' closed or left the local copy while the call was queued.
-                                     If Not Me.IsDisposed AndAlso SilaConnectionSettings.LocalCopyActive Then
+                                     If Not Me.IsDisposed AndAlso VelratoConnectionSettings.LocalCopyActive Then
                                          ' Clear the stamp, as RefreshBranchPendingNow does,
                                          ' before asking for a fresh pending count.
                                          _branchPendingStamp = Date.MinValue
@@ -132,20 +132,20 @@ Partial Public Class FrmMain
         End Try
     End Sub
     Private Sub BranchFallbackTick()
-        If Not SilaBranchProfileStore.HasAny() Then Return
+        If Not VelratoBranchProfileStore.HasAny() Then Return
         ' A branch database that is not the active local copy gets no branch indicator.
-        If SilaBranchMode.IsBranchDatabase AndAlso Not SilaConnectionSettings.LocalCopyActive Then Return
+        If SilaBranchMode.IsBranchDatabase AndAlso Not VelratoConnectionSettings.LocalCopyActive Then Return
         If Me.IsDisposed OrElse Not AuthenticatedSessionInitialized Then Return
         EnsureBranchItems()
         If _branchItems Is Nothing Then Return
         ApplyBranchNotes()
-        Dim onLocal = SilaConnectionSettings.LocalCopyActive
+        Dim onLocal = VelratoConnectionSettings.LocalCopyActive
         ' The binding is checked only while online; on the local copy the pending count and the
         ' online probe run instead.
         If Not onLocal Then ProveBranchBinding()
         If onLocal Then
             RefreshBranchPending()
-            If Not SilaBranchSync.ReturnQuestionsOff(True, BranchCompanyKey()) Then ProbeOnlineWhileLocal()
+            If Not VelratoBranchSync.ReturnQuestionsOff(True, BranchCompanyKey()) Then ProbeOnlineWhileLocal()
         End If
         ApplyBranchStatus(onLocal)
     End Sub
@@ -156,13 +156,13 @@ Partial Public Class FrmMain
         If (Date.UtcNow - _branchNoteStamp).TotalSeconds < 30 Then Return
         _branchNoteStamp = Date.UtcNow
         Try
-            Dim branch = SilaConnectionSettings.LocalCopy
+            Dim branch = VelratoConnectionSettings.LocalCopy
             If branch Is Nothing Then Return
             Dim notesStoreKey = SilaBranchOutboxHost.StoreKeyFor(branch.ConnectionString(30))
-            Dim restoreNote = SilaBranchMachineStore.TakeRestoreNote(notesStoreKey)
+            Dim restoreNote = VelratoBranchMachineStore.TakeRestoreNote(notesStoreKey)
             If restoreNote.Length > 0 Then _branchItems.ShowNotice(restoreNote)
             Dim reconcile = SilaBranchReconcile.ReadNote(notesStoreKey)
-            Dim mirrorWarning = SilaBranchMachineStore.ReadMirrorWarning(notesStoreKey)
+            Dim mirrorWarning = VelratoBranchMachineStore.ReadMirrorWarning(notesStoreKey)
             ' Reconcile text shows only when there are differences. A mirror warning is added to
             ' it or stands alone, e.g. "A" and warning "W" give "A · W", with a line feed between
             ' them in the tip.
@@ -179,9 +179,9 @@ Partial Public Class FrmMain
     End Sub
     Private Sub ApplyBranchStatus(onLocal As Boolean)
         If _branchItems Is Nothing Then Return
-        Dim branch = SilaConnectionSettings.LocalCopy
+        Dim branch = VelratoConnectionSettings.LocalCopy
         Dim branchProfile = If(onLocal AndAlso branch IsNot Nothing,
-            SilaBranchProfileStore.TryLoad(branch.CompanyDatabase), Nothing)
+            VelratoBranchProfileStore.TryLoad(branch.CompanyDatabase), Nothing)
         ' The order sets precedence: an always-local profile, then a plain local copy, then lost,
         ' then online.
         If branchProfile IsNot Nothing AndAlso branchProfile.AlwaysLocal Then
@@ -208,7 +208,7 @@ Partial Public Class FrmMain
     End Sub
     Private Sub RefreshBranchPendingNow()
         Try
-            If Me.IsDisposed OrElse _branchItems Is Nothing OrElse Not SilaConnectionSettings.LocalCopyActive Then Return
+            If Me.IsDisposed OrElse _branchItems Is Nothing OrElse Not VelratoConnectionSettings.LocalCopyActive Then Return
             ' Throttled to one refresh every 3 seconds, so a burst of child-window activations
             ' causes a single refresh.
             If (Date.UtcNow - _branchPendingStamp).TotalSeconds < 3 Then Return
@@ -223,7 +223,7 @@ Partial Public Class FrmMain
             ' This is not awaited. It runs about 5 seconds later on the thread pool, and the catch
             ' below covers only the scheduling of the call.
             Task.Delay(TimeSpan.FromSeconds(5)).ContinueWith(Function()
-                                                                 SilaBranchSync.ReturnQuestionsOff(True, SilaConnectionSettings.DatabaseOf(localConnection))
+                                                                 VelratoBranchSync.ReturnQuestionsOff(True, VelratoConnectionSettings.DatabaseOf(localConnection))
                                                                  Return 0
                                                              End Function)
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
@@ -235,9 +235,9 @@ Partial Public Class FrmMain
     End Sub
     Private Sub BranchStatusClick(sender As Object, e As ItemClickEventArgs)
         ' A pending return takes priority over opening the sync screen.
-        If SilaConnectionSettings.LocalCopyActive AndAlso _branchItems IsNot Nothing AndAlso _branchItems.ReturnReady Then
+        If VelratoConnectionSettings.LocalCopyActive AndAlso _branchItems IsNot Nothing AndAlso _branchItems.ReturnReady Then
             BranchReturnClick(sender, e)
-        ElseIf SilaConnectionSettings.LocalCopyActive Then
+        ElseIf VelratoConnectionSettings.LocalCopyActive Then
             OpenBranchSyncScreen()
         ElseIf _branchLost Then
             BranchOfferSwitch()
@@ -254,7 +254,7 @@ Partial Public Class FrmMain
         RefreshBranchPendingNow()
         FrmBranchOutbox.OpenOnBranch(Me)
         ' Recount pending changes after the sync screen call returns.
-        If SilaConnectionSettings.LocalCopyActive Then
+        If VelratoConnectionSettings.LocalCopyActive Then
             _branchPendingStamp = Date.MinValue
             RefreshBranchPending()
         End If
@@ -262,9 +262,9 @@ Partial Public Class FrmMain
     Private Sub EnsureBranchCoordinator()
         If _branchCoordinator Is Nothing Then
             _branchCoordinator = SilaBranchFallback.CreateLossCoordinator(
-                Function() Not SilaConnectionSettings.LocalCopyActive AndAlso
+                Function() Not VelratoConnectionSettings.LocalCopyActive AndAlso
                            AuthenticatedSessionInitialized AndAlso
-                           SilaBranchProfileStore.TryLoad(BranchCompanyKey()) IsNot Nothing,
+                           VelratoBranchProfileStore.TryLoad(BranchCompanyKey()) IsNot Nothing,
                 AddressOf BranchUserAvailable,
                 Function() If(BranchAskOverride IsNot Nothing,
                               BranchAskOverride.Invoke(),
@@ -272,7 +272,7 @@ Partial Public Class FrmMain
                 AddressOf SwitchToLocalAsync,
                 Sub(lost)
                     _branchLost = lost
-                    ApplyBranchStatus(SilaConnectionSettings.LocalCopyActive)
+                    ApplyBranchStatus(VelratoConnectionSettings.LocalCopyActive)
                 End Sub)
         End If
     End Sub
@@ -292,7 +292,7 @@ Partial Public Class FrmMain
                 End If
             Next
             If why Is Nothing AndAlso SilaBranchFallback.SaveInProgress() Then why = "saving"
-            If why Is Nothing AndAlso SilaIdleLogout.IdleMilliseconds() < 3000 Then why = "typing"
+            If why Is Nothing AndAlso VelratoIdleLogout.IdleMilliseconds() < 3000 Then why = "typing"
         End If
         ' Invariant culture keeps the trace timestamp format the same on any locale.
         Trace.WriteLine(Date.UtcNow.ToString("HH:mm:ss.fff", System.Globalization.CultureInfo.InvariantCulture) &

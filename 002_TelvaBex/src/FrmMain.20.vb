@@ -269,7 +269,7 @@ Partial Public Class FrmMain
         Dim permissionKey = (If(item.Name, String.Empty)).Trim()
         If permissionKey.Length = 0 Then Return False
         If Not SecurityColumnAllowed(permissionKey, True) Then Return False
-        If Not SilaModuleAccessService.PermissionAvailable(permissionKey) Then Return False
+        If Not VelratoModuleAccessService.PermissionAvailable(permissionKey) Then Return False
         Try
             If Not PermissionLicenseAllowed(permissionKey, False) Then Return False
         Catch

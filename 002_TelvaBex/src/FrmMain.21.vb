@@ -178,14 +178,14 @@ Partial Public Class FrmMain
             ' Invoices are centred on the main form; every other top-level form is sized to fill
             ' the workspace area.
             If TypeOf frm Is FrmFatora Then
-                SilaFormPlacement.CenterOnOwner(frm, Me, False)
+                VelratoFormPlacement.CenterOnOwner(frm, Me, False)
             Else
                 FitFormToWorkspaceArea(frm)
             End If
             RegisterWorkspaceTopLevelForm(frm)
         Else
             PrepareWorkspaceOwnedForm(frm, ownerForm)
-            SilaFormPlacement.CenterOnOwner(frm, ownerForm, False)
+            VelratoFormPlacement.CenterOnOwner(frm, ownerForm, False)
         End If
         ' Without an owner, the main form becomes the owner of the shown window.
         frm.Show(If(ownerForm, Me))
@@ -375,7 +375,7 @@ Partial Public Class FrmMain
         BuildSalesWorkspaceContext(documentTypes, workspaceCommands)
 
         Dim salesForm As New FrmWorkspaceSales With {.WorkspaceRibbonCommands = workspaceCommands,
-                                                     .CanViewAmounts = SilaSalesWorkspaceDataService.CanCurrentUserViewAmounts(),
+                                                     .CanViewAmounts = VelratoSalesWorkspaceDataService.CanCurrentUserViewAmounts(),
                                                      .CanOpenReport = CanUseRibbonButton(BarFatoraHaraka),
                                                      .ReportSvgImage = BarFatoraHaraka.ImageOptions.SvgImage,
                                                      .ReportCaption = BarFatoraHaraka.Caption}

@@ -17,7 +17,7 @@ Partial Public Class FrmMain
 
     Private Sub QueueIdleInvoicePreparation()
         If Not AuthenticatedSessionInitialized OrElse IsDisposed OrElse Disposing OrElse Not IsHandleCreated Then Return
-        If Not SilaStartupPerformanceSwitches.InvoiceSpare AndAlso Not SilaStartupPerformanceSwitches.InvoiceWorkspaceSpare Then Return
+        If Not VelratoStartupPerformanceSwitches.InvoiceSpare AndAlso Not VelratoStartupPerformanceSwitches.InvoiceWorkspaceSpare Then Return
 
         Dim sessionKey As String = VelratoSessionContext.Current.CacheKey
         ' Spares built for an earlier session are disposed before the new key is stored. Discard
@@ -37,11 +37,11 @@ Partial Public Class FrmMain
     End Sub
 
     Private Function NeedsInvoiceSpare() As Boolean
-        Return SilaStartupPerformanceSwitches.InvoiceSpare AndAlso _invoiceSpare Is Nothing
+        Return VelratoStartupPerformanceSwitches.InvoiceSpare AndAlso _invoiceSpare Is Nothing
     End Function
 
     Private Function NeedsSalesWorkspaceSpare() As Boolean
-        Return SilaStartupPerformanceSwitches.InvoiceWorkspaceSpare AndAlso
+        Return VelratoStartupPerformanceSwitches.InvoiceWorkspaceSpare AndAlso
                UseSilaWorkspace AndAlso
                Not _salesWorkspaceSparePrepared AndAlso
                BarFatoraPay.Enabled
@@ -154,7 +154,7 @@ Partial Public Class FrmMain
     End Function
 
     Private Function TakeSalesWorkspaceSpare() As FrmWorkspaceSales
-        If Not SilaStartupPerformanceSwitches.InvoiceWorkspaceSpare OrElse
+        If Not VelratoStartupPerformanceSwitches.InvoiceWorkspaceSpare OrElse
            _idleInvoicePreparationSession <> VelratoSessionContext.Current.CacheKey Then
             Return Nothing
         End If
@@ -200,7 +200,7 @@ Partial Public Class FrmMain
         End If
         ' Warm-up failures are ignored; the form still opens and loads its own data.
         Try
-            SilaInvoiceStartupCache.WarmUpCoreInvoiceData()
+            VelratoInvoiceStartupCache.WarmUpCoreInvoiceData()
         Catch
         End Try
         Dim frm As New FrmItemJardMemo
@@ -282,7 +282,7 @@ Partial Public Class FrmMain
             Try
                 If SilaCloudRuntime.IsOnline OrElse
                        (OBJ IsNot Nothing AndAlso OBJ.SQLconn IsNot Nothing AndAlso
-                        SilaServiceJobClient.DeskSlimmingCachedOn(OBJ.SQLconn.ConnectionString)) Then
+                        VelratoServiceJobClient.DeskSlimmingCachedOn(OBJ.SQLconn.ConnectionString)) Then
                     intervalMs = 900000   ' 15 min
                 End If
             Catch
@@ -308,7 +308,7 @@ Partial Public Class FrmMain
         ' While minimized with desk slimming cached, the refresh is skipped and only recorded in
         ' the flag.
         If WindowState = FormWindowState.Minimized AndAlso connKey <> "" AndAlso
-           SilaServiceJobClient.DeskSlimmingCachedOn(connKey) Then
+           VelratoServiceJobClient.DeskSlimmingCachedOn(connKey) Then
             _systemAlertsRefreshSkippedWhileMinimized = True
             Exit Sub
         End If
@@ -360,7 +360,7 @@ Partial Public Class FrmMain
         Try
             Return OBJ IsNot Nothing AndAlso OBJ.SQLconn IsNot Nothing AndAlso
                 OBJ.SQLconn.ConnectionString <> "" AndAlso
-                SilaInvoiceApprovalLedger.PendingCount(OBJ.SQLconn.ConnectionString) > 0
+                VelratoInvoiceApprovalLedger.PendingCount(OBJ.SQLconn.ConnectionString) > 0
         Catch
             Return False
         End Try
@@ -423,10 +423,10 @@ Partial Public Class FrmMain
                     ' The main server stays visible.
                     If Not My.Settings.IsMainServer Then Me.Hide()
                     RunExitStep("backup", Sub()
-                                              If SilaMainDeviceExitBackupGate.SkipExitBackup() OrElse SilaBackupFolderService.IsAutomaticBackupDisabled() Then
+                                              If SilaMainDeviceExitBackupGate.SkipExitBackup() OrElse VelratoBackupFolderService.IsAutomaticBackupDisabled() Then
                                                   Exit Sub
                                               End If
-                                              If Not SilaBackupFolderService.IsBackupOwnerDevice Then
+                                              If Not VelratoBackupFolderService.IsBackupOwnerDevice Then
                                                   Trace.WriteLine("SILA_AUTOMATIC_BACKUP SKIPPED_NOT_OWNER_DEVICE")
                                                   Exit Sub
                                               End If
@@ -460,7 +460,7 @@ Partial Public Class FrmMain
                     ' With no port, the credentialed overload is used only when an sa name is
                     ' configured. With a port, credentials are always passed.
                     If AccessPort = "" Then
-                        If SilaConnectionSettings.name_sa <> "" Then
+                        If VelratoConnectionSettings.name_sa <> "" Then
                             ERR = OBJ.BackupDataBase(ServerName, DataBaseName, UserID, UserPassword, BackUpSql.FileName)
                         Else
                             ERR = OBJ.BackupDataBase(ServerName, DataBaseName, BackUpSql.FileName)
@@ -500,18 +500,18 @@ Partial Public Class FrmMain
 
     Private Sub StartIdleLogoutWatch()
         ' The timer runs only when a positive idle limit is configured for the user.
-        IdleLogoutTimer.Enabled = SilaIdleLogout.ConfiguredMinutes(UserDr) > 0
+        IdleLogoutTimer.Enabled = VelratoIdleLogout.ConfiguredMinutes(UserDr) > 0
     End Sub
 
     Private Sub IdleLogoutTimer_Tick(sender As Object, e As EventArgs) Handles IdleLogoutTimer.Tick
-        If SilaIdleLogout.ShouldLogout(UserDr) Then PerformIdleLogout()
+        If VelratoIdleLogout.ShouldLogout(UserDr) Then PerformIdleLogout()
     End Sub
 
     ''' <summary>Closes every other open form and re-runs the startup flow, as a fresh login.</summary>
     Friend Sub PerformIdleLogout()
         ' The timer is disabled first so no second logout starts while forms are closing.
         IdleLogoutTimer.Enabled = False
-        SilaReadOnlyDataLoader.ClearSessionCache()
+        VelratoReadOnlyDataLoader.ClearSessionCache()
         SetUserHistory(0, 0, "تسجيل الخروج", "خروج تلقائي لعدم الاستعمال باسم مستخدم: [ " & UserCaption & " ]  عند الساعة: " & Now & " ")
         Try
             ' ToList takes a snapshot, because closing a form removes it from OpenForms during the
@@ -525,7 +525,7 @@ Partial Public Class FrmMain
         End Try
         ' This is reset so the next exit asks about open shifts again for the new login.
         ShiftExitPromptHandled = False
-        SilaStartupCoordinator.Reauthenticate(Me)
+        VelratoStartupCoordinator.Reauthenticate(Me)
     End Sub
 
     Private Sub CloseTimer_Tick(sender As Object, e As EventArgs) Handles CloseTimer.Tick
@@ -541,8 +541,8 @@ Partial Public Class FrmMain
     Private Sub AutoBackUpTimer_Tick(sender As Object, e As EventArgs) Handles AutoBackUpTimer.Tick
         ' AutoBackupRunning stops a tick from starting a second backup while one is still in
         ' progress.
-        If AutoBackupRunning OrElse SilaMainDeviceBackupGate.ServiceBacksUpThisCompany() OrElse SilaBackupFolderService.IsAutomaticBackupDisabled() Then Exit Sub
-        If Not SilaBackupFolderService.IsBackupOwnerDevice Then
+        If AutoBackupRunning OrElse SilaMainDeviceBackupGate.ServiceBacksUpThisCompany() OrElse VelratoBackupFolderService.IsAutomaticBackupDisabled() Then Exit Sub
+        If Not VelratoBackupFolderService.IsBackupOwnerDevice Then
             Trace.WriteLine("SILA_AUTOMATIC_BACKUP SKIPPED_NOT_OWNER_DEVICE")
             Exit Sub
         End If

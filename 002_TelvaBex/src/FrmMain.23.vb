@@ -15,7 +15,7 @@ Partial Public Class FrmMain
         ' this sign-out a second time while the box is still up.
         LogoutTimer.Enabled = False
         IdleLogoutTimer.Enabled = False
-        VelratoUserSingleSession.Forget()
+        SilaUserSingleSession.Forget()
         ' A failure to show the notice is swallowed, so the history entry and the return to login
         ' still happen.
         Try
@@ -102,31 +102,31 @@ Partial Public Class FrmMain
     Private Sub BarCustomer_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarCustomer.ItemClick
         ' Account cards are opened by their bar item name as the key. ShowWorkspaceAwareForm is
         ' handed over so the card is shown the same way as the other screens.
-        VelratoAccountScreens.OpenCard(Me, "BarCustomer", AddressOf ShowWorkspaceAwareForm)
+        SilaAccountScreens.OpenCard(Me, "BarCustomer", AddressOf ShowWorkspaceAwareForm)
     End Sub
     Private Sub BarSupplier_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarSupplier.ItemClick
-        VelratoAccountScreens.OpenCard(Me, "BarSupplier", AddressOf ShowWorkspaceAwareForm)
+        SilaAccountScreens.OpenCard(Me, "BarSupplier", AddressOf ShowWorkspaceAwareForm)
     End Sub
     Private Sub BarEmployee_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarEmployee.ItemClick
-        VelratoAccountScreens.OpenCard(Me, "BarEmployee", AddressOf ShowWorkspaceAwareForm)
+        SilaAccountScreens.OpenCard(Me, "BarEmployee", AddressOf ShowWorkspaceAwareForm)
     End Sub
     Private Sub BarMasrof_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarMasrof.ItemClick
-        VelratoAccountScreens.OpenCard(Me, "BarMasrof", AddressOf ShowWorkspaceAwareForm)
+        SilaAccountScreens.OpenCard(Me, "BarMasrof", AddressOf ShowWorkspaceAwareForm)
     End Sub
     Private Sub BarKhazena_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarKhazena.ItemClick
-        VelratoAccountScreens.OpenCard(Me, "BarKhazena", AddressOf ShowWorkspaceAwareForm)
+        SilaAccountScreens.OpenCard(Me, "BarKhazena", AddressOf ShowWorkspaceAwareForm)
     End Sub
     Private Sub BarBank_ItemClick_1(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarBank.ItemClick
-        VelratoAccountScreens.OpenCard(Me, "BarBank", AddressOf ShowWorkspaceAwareForm)
+        SilaAccountScreens.OpenCard(Me, "BarBank", AddressOf ShowWorkspaceAwareForm)
     End Sub
     Private Sub BarMandob_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarMandob.ItemClick
-        VelratoAccountScreens.OpenCard(Me, "BarMandob", AddressOf ShowWorkspaceAwareForm)
+        SilaAccountScreens.OpenCard(Me, "BarMandob", AddressOf ShowWorkspaceAwareForm)
     End Sub
     Private Sub BarOtherMaden_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarOtherMaden.ItemClick
-        VelratoAccountScreens.OpenCard(Me, "BarOtherMaden", AddressOf ShowWorkspaceAwareForm)
+        SilaAccountScreens.OpenCard(Me, "BarOtherMaden", AddressOf ShowWorkspaceAwareForm)
     End Sub
     Private Sub BarOtherDaen_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarOtherDaen.ItemClick
-        VelratoAccountScreens.OpenCard(Me, "BarOtherDaen", AddressOf ShowWorkspaceAwareForm)
+        SilaAccountScreens.OpenCard(Me, "BarOtherDaen", AddressOf ShowWorkspaceAwareForm)
     End Sub
     Private Sub BarCustomerGroup_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarCustomerGroup.ItemClick
         Dim fr As New FrmCustomerGroups
@@ -341,10 +341,10 @@ Partial Public Class FrmMain
     Private Sub BarFatoraTempPay_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarFatoraTempPay.ItemClick
         ' Types 5, 13, 15 and 16 take their caption from VelratoDocumentTypeNames. The other
         ' invoice types pass fixed captions.
-        ShowFatoraFromMain(5, VelratoDocumentTypeNames.Name(5), False, False, 0, 0, Nothing)
+        ShowFatoraFromMain(5, SilaDocumentTypeNames.Name(5), False, False, 0, 0, Nothing)
     End Sub
     Private Sub BarFatoraTempShra_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarFatoraTempShra.ItemClick
-        ShowFatoraFromMain(13, VelratoDocumentTypeNames.Name(13), False, False, 0, 0, Nothing)
+        ShowFatoraFromMain(13, SilaDocumentTypeNames.Name(13), False, False, 0, 0, Nothing)
     End Sub
     Private Sub BarFatoraStore_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarFatoraStore.ItemClick
         ShowFatoraFromMain(10, "مذكرة مخزون", False, False, 0, 0, Nothing)
@@ -383,10 +383,10 @@ Partial Public Class FrmMain
         ShowWorkspaceAwareForm(fr, Me)
     End Sub
     Private Sub BarFatoraSarfNo_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarFatoraSarf.ItemClick
-        ShowFatoraFromMain(15, VelratoDocumentTypeNames.Name(15), False, False, 0, 0, Nothing)
+        ShowFatoraFromMain(15, SilaDocumentTypeNames.Name(15), False, False, 0, 0, Nothing)
     End Sub
     Private Sub BarFatoraEstelamNo_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarFatoraEstelam.ItemClick
-        ShowFatoraFromMain(16, VelratoDocumentTypeNames.Name(16), False, False, 0, 0, Nothing)
+        ShowFatoraFromMain(16, SilaDocumentTypeNames.Name(16), False, False, 0, 0, Nothing)
     End Sub
 
 #End Region
@@ -445,7 +445,7 @@ Partial Public Class FrmMain
         ShowWorkspaceAwareForm(fr, Me)
     End Sub
     Private Sub BarTree_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarTree.ItemClick
-        VelratoAccountScreens.OpenChart(Me, AddressOf ShowWorkspaceAwareForm)
+        SilaAccountScreens.OpenChart(Me, AddressOf ShowWorkspaceAwareForm)
     End Sub
 
 #End Region

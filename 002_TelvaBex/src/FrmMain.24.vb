@@ -52,7 +52,7 @@ Partial Public Class FrmMain
     Private Sub BarWebSyncCenter_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarWebSyncCenter.ItemClick
         ' The sync center opens only when the web service is available, the private features apply
         ' and the permission check passes. AndAlso skips the later checks once one fails.
-        If SilaWebAvailability.IsAvailable AndAlso SilaPrivateFeatures.IsEligible() AndAlso PermissionLicenseAllowed("BarWebSyncCenter", True) Then
+        If SilaWebAvailability.IsAvailable AndAlso VelratoPrivateFeatures.IsEligible() AndAlso PermissionLicenseAllowed("BarWebSyncCenter", True) Then
             Dim FrmSilaSyncCenter As New FrmSilaSyncCenter
             For Each FrmMdi As Form In My.Application.OpenForms
                 If FrmMdi.Name = CType(FrmSilaSyncCenter, Control).Name And FrmSilaSyncCenter.Text = FrmMdi.Text Then
@@ -76,14 +76,14 @@ Partial Public Class FrmMain
     ''' </summary>
     Friend Sub RefreshBranchSession()
         RefreshBranchStatus()
-        SilaWorkspaceAuthorizationService.InvalidateDataScopeCache()
-        SilaWorkspaceReferenceCache.Invalidate()
+        VelratoWorkspaceAuthorizationService.InvalidateDataScopeCache()
+        VelratoWorkspaceReferenceCache.Invalidate()
     End Sub
 
     Private Sub RefreshBranchStatus()
         If SilaBranchMode.IsBranchDatabase Then
-            Dim local As SilaBranchLocalProfile = SilaConnectionSettings.LocalCopy
-            If SilaConnectionSettings.LocalCopyActive AndAlso local IsNot Nothing Then
+            Dim local As SilaBranchLocalProfile = VelratoConnectionSettings.LocalCopy
+            If VelratoConnectionSettings.LocalCopyActive AndAlso local IsNot Nothing Then
                 ' A null profile name is treated as empty, so the Length checks below never see
                 ' Nothing.
                 Dim branchName As String = If(local.BranchName, String.Empty).Trim()
@@ -175,8 +175,8 @@ Partial Public Class FrmMain
             ' The status is updated before the data-scope and reference caches are invalidated,
             ' the same order as RefreshBranchSession.
             RefreshBranchStatus()
-            SilaWorkspaceAuthorizationService.InvalidateDataScopeCache()
-            SilaWorkspaceReferenceCache.Invalidate()
+            VelratoWorkspaceAuthorizationService.InvalidateDataScopeCache()
+            VelratoWorkspaceReferenceCache.Invalidate()
             If UseSilaWorkspace Then
                 ' The active module is closed before the home utilities are rebound and shown, so
                 ' no module keeps data from the previous branch.

@@ -66,7 +66,7 @@ Partial Public Class FrmMain
         ' Showing CRM needs both the CRM availability check and access to the "CRM" scope.
         ' Availability alone only sets Enabled during initialisation and is overridden here.
         Dim canOpenCrm As Boolean =
-            VelratoCrmDesktop.Available() AndAlso
+            SilaCrmDesktop.Available() AndAlso
             VelratoModuleAccessService.ScopeAvailable("CRM")
         crmButton.Enabled = canOpenCrm
         crmButton.Visibility = If(canOpenCrm, DevExpress.XtraBars.BarItemVisibility.Always, DevExpress.XtraBars.BarItemVisibility.Never)
@@ -96,7 +96,7 @@ Partial Public Class FrmMain
         ' The controls already exist, so only refresh them. Going on would add a second page and
         ' attach every click and style handler again.
         If crmButton IsNot Nothing Then
-            crmButton.Enabled = VelratoCrmDesktop.Available()
+            crmButton.Enabled = SilaCrmDesktop.Available()
             ApplyCrmRibbonPageIcon()
             Return
         End If
@@ -104,26 +104,26 @@ Partial Public Class FrmMain
         crmButton = New DevExpress.XtraBars.BarButtonItem(RibbonControl1.Manager, "علاقات العملاء") With {
             .Name = "BarCRM",
             .RibbonStyle = DevExpress.XtraBars.Ribbon.RibbonItemStyles.Large,
-            .Enabled = VelratoCrmDesktop.Available()
+            .Enabled = SilaCrmDesktop.Available()
         }
         crmButton.ImageOptions.SvgImage = VelratoCrmUi.Icon("Crm")
 
         crmDealsButton = New DevExpress.XtraBars.BarButtonItem(RibbonControl1.Manager, "الفرص") With {
             .Name = "BarCrmDeals",
             .RibbonStyle = DevExpress.XtraBars.Ribbon.RibbonItemStyles.Large,
-            .Enabled = VelratoCrmDesktop.Available()
+            .Enabled = SilaCrmDesktop.Available()
         }
         crmDealsButton.ImageOptions.SvgImage = VelratoCrmUi.Icon("Deal")
         crmCasesButton = New DevExpress.XtraBars.BarButtonItem(RibbonControl1.Manager, "خدمة العملاء") With {
             .Name = "BarCrmCases",
             .RibbonStyle = DevExpress.XtraBars.Ribbon.RibbonItemStyles.Large,
-            .Enabled = VelratoCrmDesktop.Available()
+            .Enabled = SilaCrmDesktop.Available()
         }
         crmCasesButton.ImageOptions.SvgImage = VelratoCrmUi.Icon("Case")
         crmCustomerFileButton = New DevExpress.XtraBars.BarButtonItem(RibbonControl1.Manager, "ملف العميل") With {
             .Name = "BarCrmCustomerFile",
             .RibbonStyle = DevExpress.XtraBars.Ribbon.RibbonItemStyles.Large,
-            .Enabled = VelratoCrmDesktop.Available()
+            .Enabled = SilaCrmDesktop.Available()
         }
         crmCustomerFileButton.ImageOptions.SvgImage = VelratoCrmUi.Icon("Party")
         Dim styleChangedHandler As EventHandler =
@@ -182,16 +182,16 @@ Partial Public Class FrmMain
         ' RibbonControl1.Pages.
         RibbonControl1.Pages.Insert(RibbonControl1.Pages.IndexOf(RibbonPageArchive), crmRibbonPage)
 
-        AddHandler crmButton.ItemClick, Sub() VelratoCrmDesktop.Open(Me)
-        AddHandler crmDealsButton.ItemClick, Sub() VelratoCrmDesktop.OpenDeals(Me)
-        AddHandler crmCasesButton.ItemClick, Sub() VelratoCrmDesktop.OpenCases(Me)
+        AddHandler crmButton.ItemClick, Sub() SilaCrmDesktop.Open(Me)
+        AddHandler crmDealsButton.ItemClick, Sub() SilaCrmDesktop.OpenDeals(Me)
+        AddHandler crmCasesButton.ItemClick, Sub() SilaCrmDesktop.OpenCases(Me)
         AddHandler crmCustomerFileButton.ItemClick, Sub() OpenCrmCustomerFileFromRibbon()
     End Sub
 
     Private Sub OpenCrmCustomerFileFromRibbon()
         Try
             ' Without a licence the action ends silently, with no message.
-            If Not VelratoCrmDesktop.HasLicense() Then
+            If Not SilaCrmDesktop.HasLicense() Then
                 Return
             End If
             Using picker As New Modules.CRM.FrmCrmPickParty()

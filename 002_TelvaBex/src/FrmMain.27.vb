@@ -63,11 +63,11 @@ Partial Public Class FrmMain
     Private Async Function WaitForApprovalLedgerBeforeCompanySwitchAsync() As Task
         Dim branchConnection = If(OBJ IsNot Nothing AndAlso OBJ.SQLconn IsNot Nothing,
             OBJ.SQLconn.ConnectionString, "")
-        If branchConnection = "" OrElse SilaInvoiceApprovalLedger.PendingCount(branchConnection) = 0 Then Exit Function
+        If branchConnection = "" OrElse VelratoInvoiceApprovalLedger.PendingCount(branchConnection) = 0 Then Exit Function
         DevExpress.XtraSplashScreen.SplashScreenManager.
             ShowDefaultWaitForm("تبديل الشركة", "يجري اكتمال اعتماد الفواتير...")
         Try
-            Await SilaInvoiceApprovalLedger.WaitPendingAsync(branchConnection)
+            Await VelratoInvoiceApprovalLedger.WaitPendingAsync(branchConnection)
         Finally
             ' Errors on close are swallowed so they cannot mask an exception from
             ' WaitPendingAsync.
@@ -78,7 +78,7 @@ Partial Public Class FrmMain
         ' The busy flag blocks a second click while the switch is awaiting.
         If _cloudSwitchBusy OrElse Not AuthenticatedSessionInitialized _
             OrElse Not SilaCloudRuntime.IsOnline _
-            OrElse SilaStartupCoordinator.IsCoordinatedStartup _
+            OrElse VelratoStartupCoordinator.IsCoordinatedStartup _
             OrElse OBJ.ToDec(User, Nothing) = 0 Then Exit Sub
         _cloudSwitchBusy = True
         Try
@@ -88,7 +88,7 @@ Partial Public Class FrmMain
             Await WaitForApprovalLedgerBeforeCompanySwitchAsync()
             If Not SilaCompanyNavigation.CloseBusinessForms(Me, FrmChoseCombany) Then Exit Sub
             SetUserHistory(0, 0, "تبديل الشركة", "خروج المستخدم من الشركة للانتقال إلى عميل أو شركة أخرى")
-            Await SilaStartupCoordinator.SwitchToCompanySelection(Me)
+            Await VelratoStartupCoordinator.SwitchToCompanySelection(Me)
         Catch ex As Exception
             FrmSilaErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال الانتقال.", ex, "FrmMain.SwitchCloudCompany", Me,
@@ -125,12 +125,12 @@ Partial Public Class FrmMain
         Try
             ' 60 s when online or slimming is cached, else 15 s. Branch profiles tighten this to 3
             ' s while failing, otherwise cap it at 10 s offline or 20 s online.
-            Dim interval = If(SilaCloudRuntime.IsOnline OrElse SilaServiceJobClient.DeskSlimmingCachedOn(connectionString),
+            Dim interval = If(SilaCloudRuntime.IsOnline OrElse VelratoServiceJobClient.DeskSlimmingCachedOn(connectionString),
                 60000, 15000)
-            If SilaBranchProfileStore.HasAny() AndAlso Not SilaCloudRuntime.IsOnline Then
+            If VelratoBranchProfileStore.HasAny() AndAlso Not SilaCloudRuntime.IsOnline Then
                 interval = If(_connectionHealthFailures > 0, 3000, Math.Min(interval, 10000))
             End If
-            If SilaBranchProfileStore.HasAny() AndAlso SilaCloudRuntime.IsOnline Then
+            If VelratoBranchProfileStore.HasAny() AndAlso SilaCloudRuntime.IsOnline Then
                 interval = If(_connectionHealthFailures > 0, 3000, Math.Min(interval, 20000))
             End If
             If _connectionHealthTimer IsNot Nothing AndAlso _connectionHealthTimer.Interval <> interval Then
@@ -203,7 +203,7 @@ Partial Public Class FrmMain
             If IsDisposed OrElse connectionString <> OBJ.SQLconn.ConnectionString Then Exit Sub
             _connectionHealthFailures += 1
             If _connectionHealthTimer IsNot Nothing AndAlso Not SilaCloudRuntime.IsOnline AndAlso
-                    SilaBranchProfileStore.HasAny() AndAlso _connectionHealthTimer.Interval > 3000 Then
+                    VelratoBranchProfileStore.HasAny() AndAlso _connectionHealthTimer.Interval > 3000 Then
                 ' Restarting the timer makes the 3 s retry count from now instead of after the old
                 ' interval.
                 _connectionHealthTimer.Stop()

@@ -32,23 +32,23 @@ Partial Public Class FrmMain
         Dim invoiceStopwatch As System.Diagnostics.Stopwatch = Nothing
         Dim usedInvoiceSpare As Boolean
 
-        If SilaWorkspacePerformanceOptions.EnablePerformanceTrace Then
+        If VelratoWorkspacePerformanceOptions.EnablePerformanceTrace Then
             invoiceStopwatch = System.Diagnostics.Stopwatch.StartNew()
         End If
 
         Try
             Try
-                SilaInvoiceStartupCache.WarmUpCommonInvoiceDataAsync(Nothing)
+                VelratoInvoiceStartupCache.WarmUpCommonInvoiceDataAsync(Nothing)
             Catch
             End Try
 
             Dim invoiceForm As FrmFatora = Nothing
-            If SilaStartupPerformanceSwitches.InvoiceSpare Then
+            If VelratoStartupPerformanceSwitches.InvoiceSpare Then
                 invoiceForm = TakeInvoiceSpare(startupSessionCacheKey)
             End If
             usedInvoiceSpare = invoiceForm IsNot Nothing
             If invoiceForm Is Nothing Then
-                If Not SilaStartupPerformanceSwitches.InvoiceSpare Then
+                If Not VelratoStartupPerformanceSwitches.InvoiceSpare Then
                     Await SilaInvoiceUiWarmup.EnsureCompletedAsync()
                 End If
                 ' After the await the main form may have closed. Exit Try still runs Finally, so
@@ -56,7 +56,7 @@ Partial Public Class FrmMain
                 If IsDisposed OrElse Disposing Then Exit Try
                 ' If the session changed since this call started, the invoice is dropped rather
                 ' than opened against another session.
-                If SilaStartupPerformanceSwitches.InvoiceSpare AndAlso startupSessionCacheKey <> VelratoSessionContext.Current.CacheKey Then Exit Try
+                If VelratoStartupPerformanceSwitches.InvoiceSpare AndAlso startupSessionCacheKey <> VelratoSessionContext.Current.CacheKey Then Exit Try
                 invoiceForm = New FrmFatora
             End If
             invoiceForm.TrackInvoiceOpening(invoiceStopwatch, usedInvoiceSpare)
@@ -170,7 +170,7 @@ Partial Public Class FrmMain
                 MainActivatedCheckRunning = True
                 ' The user number is converted to Long and formatted with the invariant culture,
                 ' so only digits reach the SQL text.
-                Dim userDt As DataTable = Await SilaReadOnlyDataLoader.ExecuteDataTableAsync("SELECT EndSession FROM TblUser WHERE UserNo=" & CLng(OBJ.ToDec(User, Nothing)).ToString(Globalization.CultureInfo.InvariantCulture) & " ", 30, Nothing)
+                Dim userDt As DataTable = Await VelratoReadOnlyDataLoader.ExecuteDataTableAsync("SELECT EndSession FROM TblUser WHERE UserNo=" & CLng(OBJ.ToDec(User, Nothing)).ToString(Globalization.CultureInfo.InvariantCulture) & " ", 30, Nothing)
                 If IsDisposed OrElse Disposing OrElse activationCacheKey <> VelratoSessionContext.Current.CacheKey OrElse userDt Is Nothing OrElse userDt.Rows.Count = 0 Then Exit Sub
 
                 If OBJ.ToDec(userDt.Rows(0)("EndSession"), Nothing) = 1 Then
@@ -194,7 +194,7 @@ Partial Public Class FrmMain
         Try
             SplashScreenManager.ShowDefaultWaitForm("الخروج", "يجري اكتمال اعتماد الفواتير...")
             ' With no connection string, nothing is awaited.
-            If connectionString <> "" Then Await SilaInvoiceApprovalLedger.WaitPendingAsync(connectionString)
+            If connectionString <> "" Then Await VelratoInvoiceApprovalLedger.WaitPendingAsync(connectionString)
         Catch
         Finally
             Try

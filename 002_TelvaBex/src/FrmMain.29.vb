@@ -46,7 +46,7 @@ Partial Public Class FrmMain
     ''' round exits early or fails.
     ''' </summary>
     Private Async Sub LogoutTimer_Tick(sender As Object, e As EventArgs) Handles LogoutTimer.Tick
-        If LogoutCheckRunning OrElse VelratoCompanyLinkState.IsLost Then
+        If LogoutCheckRunning OrElse SilaCompanyLinkState.IsLost Then
             Exit Sub
         End If
 
@@ -64,8 +64,8 @@ Partial Public Class FrmMain
             cacheKeyAtPoll = VelratoSessionContext.Current.CacheKey
             userAtPoll = OBJ.ToDec(User, Nothing)
             forceSettingsOnly = VelratoCloudRuntime.IsOnline
-            lockedSessionId = VelratoUserSingleSession.CurrentSessionId
-            watchingLocked = VelratoUserSingleSession.IsWatching(userAtPoll)
+            lockedSessionId = SilaUserSingleSession.CurrentSessionId
+            watchingLocked = SilaUserSingleSession.IsWatching(userAtPoll)
             If forceSettingsOnly Then
                 ' Only the online query can be cancelled. It is reached through
                 ' _sessionPollCancellation, and the other two queries pass no token.
@@ -113,9 +113,9 @@ Partial Public Class FrmMain
             If watchingLocked AndAlso
                userAtPoll <> 0 AndAlso
                data.Columns.Contains("ActiveSessionID") AndAlso
-               lockedSessionId = VelratoUserSingleSession.CurrentSessionId AndAlso
-               VelratoUserSingleSession.IsReplaced(data.Rows(0)("ActiveSessionID"), lockedSessionId) Then
-                HandleSingleSessionReplaced(VelratoUserSingleSession.DescribePlace(data.Rows(0)("ActiveSource"), data.Rows(0)("ActiveComputer")))
+               lockedSessionId = SilaUserSingleSession.CurrentSessionId AndAlso
+               SilaUserSingleSession.IsReplaced(data.Rows(0)("ActiveSessionID"), lockedSessionId) Then
+                HandleSingleSessionReplaced(SilaUserSingleSession.DescribePlace(data.Rows(0)("ActiveSource"), data.Rows(0)("ActiveComputer")))
                 Exit Sub
             End If
             ' When not online, a missing settings row ends the round before EndSession is looked
@@ -226,7 +226,7 @@ Partial Public Class FrmMain
     '                 REMINDER TIMER - LOAD DUE ALERTS
     ' ===================================================================
     Private Async Sub ReminderTimerTick(sender As Object, e As EventArgs)
-        If _reminderRunning OrElse Me.IsDisposed OrElse VelratoCompanyLinkState.IsLost Then
+        If _reminderRunning OrElse Me.IsDisposed OrElse SilaCompanyLinkState.IsLost Then
             Exit Sub
         End If
 
@@ -251,7 +251,7 @@ Partial Public Class FrmMain
             ' The database work runs off the UI thread. The machine name is read before that.
             Dim roundResult As ReminderRoundResult = Await Task.Run(Function() LoadReminderRound(connectionString, userNo, machineName))
 
-            If Me.IsDisposed OrElse VelratoCompanyLinkState.IsLost OrElse sessionKey <> VelratoSessionContext.Current.CacheKey Then
+            If Me.IsDisposed OrElse SilaCompanyLinkState.IsLost OrElse sessionKey <> VelratoSessionContext.Current.CacheKey Then
                 Exit Sub
             End If
 
@@ -273,7 +273,7 @@ Partial Public Class FrmMain
             Trace.WriteLine("Reminder round failed: " & ex.GetType().Name & ": " & ex.Message)
         Finally
             _reminderRunning = False
-            If Not Me.IsDisposed AndAlso Not VelratoCompanyLinkState.IsLost AndAlso _reminderTimer IsNot Nothing AndAlso VelratoSessionContext.Current.CacheKey = _reminderSessionKey Then
+            If Not Me.IsDisposed AndAlso Not SilaCompanyLinkState.IsLost AndAlso _reminderTimer IsNot Nothing AndAlso VelratoSessionContext.Current.CacheKey = _reminderSessionKey Then
                 ' Interval is in milliseconds.
                 _reminderTimer.Interval = nextSeconds * 1000
                 _reminderTimer.Start()

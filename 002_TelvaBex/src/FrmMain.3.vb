@@ -91,7 +91,7 @@ Partial Public Class FrmMain
     Private Sub BindCompanyLink()
         ' The flag stops repeated calls from adding the static handler more than once.
         If Not _companyLinkSubscribed Then
-            AddHandler VelratoCompanyLinkState.Changed, AddressOf CompanyLinkChanged
+            AddHandler SilaCompanyLinkState.Changed, AddressOf CompanyLinkChanged
             _companyLinkSubscribed = True
         End If
         ' While a branch switch is running, the session passed on earlier is left in place.
@@ -105,7 +105,7 @@ Partial Public Class FrmMain
 
             session = OBJ.SQLconn.ConnectionString
         End If
-        VelratoCompanyLinkState.SetSession(session)
+        SilaCompanyLinkState.SetSession(session)
     End Sub
 
     ''' <summary>
@@ -114,16 +114,16 @@ Partial Public Class FrmMain
     Private Sub DetachCompanyLink(sender As Object, e As EventArgs) Handles Me.Disposed
         ' Only a handler that was actually added is removed, and the session is cleared with it.
         If _companyLinkSubscribed Then
-            RemoveHandler VelratoCompanyLinkState.Changed, AddressOf CompanyLinkChanged
+            RemoveHandler SilaCompanyLinkState.Changed, AddressOf CompanyLinkChanged
             _companyLinkSubscribed = False
-            VelratoCompanyLinkState.SetSession(Nothing)
+            SilaCompanyLinkState.SetSession(Nothing)
         End If
     End Sub
 
     Private Sub CompanyLinkChanged(sender As Object, e As EventArgs)
         ' Changed can be raised after this form is gone, so late events are ignored.
         If IsDisposed OrElse Disposing Then Exit Sub
-        If VelratoCompanyLinkState.IsLost Then
+        If SilaCompanyLinkState.IsLost Then
             ShowConnectionHealthLost()
             ' Only the first lost event records state. Later lost events would otherwise overwrite
             ' the "was running" flags with the stopped state.
@@ -156,7 +156,7 @@ Partial Public Class FrmMain
                 BranchFallbackProbe(False, Nothing)
                 BranchFallbackProbe(False, Nothing)
             End If
-        ElseIf _periodicPaused AndAlso Not VelratoCompanyLinkState.IsLost Then
+        ElseIf _periodicPaused AndAlso Not SilaCompanyLinkState.IsLost Then
             ' The lost flag is cleared even during a branch switch. _periodicPaused stays True
             ' then, so a later healthy event still performs the resume.
             _branchLost = False
@@ -214,7 +214,7 @@ Partial Public Class FrmMain
         ' A refresh runs when the session or link generation has changed, or when the retry time
         ' has passed. DateTime.MinValue means no retry is scheduled.
         If _lastDocumentsSession <> VelratoSessionContext.Current.Generation OrElse
-            _lastDocumentsGeneration <> VelratoCompanyLinkState.SessionGeneration OrElse
+            _lastDocumentsGeneration <> SilaCompanyLinkState.SessionGeneration OrElse
             (_documentsRetryUtc <> DateTime.MinValue AndAlso
              DateTime.UtcNow >= _documentsRetryUtc) Then
 
@@ -232,7 +232,7 @@ Partial Public Class FrmMain
         Return Not IsDisposed AndAlso Not Disposing AndAlso
             AuthenticatedSessionInitialized AndAlso
             Not VelratoConnectionSettings.LocalCopyActive AndAlso
-            Not VelratoCompanyLinkState.IsLost AndAlso
+            Not SilaCompanyLinkState.IsLost AndAlso
             Object.ReferenceEquals(session, VelratoSessionContext.Current) AndAlso
             String.Equals(company, BranchCompanyKey(), StringComparison.OrdinalIgnoreCase)
     End Function
@@ -444,7 +444,7 @@ Partial Public Class FrmMain
 
     Private Shared Function OrderProductionTrackingAllowed() As Boolean
         Try
-            Return VelratoOrderWorkflowHost.CanExecute("workorders.reports.access") OrElse
+            Return SilaOrderWorkflowHost.CanExecute("workorders.reports.access") OrElse
                 VelratoPermissionEvaluator.CanExecuteDocument(17L, "Access", True)
         Catch
             Return False
@@ -475,13 +475,13 @@ Partial Public Class FrmMain
             ' the general production permission.
             If workOrderType > 0 AndAlso
                 VelratoPermissionEvaluator.CanExecuteDocument(workOrderType, "Create", True) Then
-                Dim workorderAdmission = VelratoOrderWorkflowHost.PermissionKey(workOrderType, "fromorder")
+                Dim workorderAdmission = SilaOrderWorkflowHost.PermissionKey(workOrderType, "fromorder")
                 ' An empty key means this book needs no "fromorder" permission.
-                If workorderAdmission = String.Empty OrElse VelratoOrderWorkflowHost.CanExecute(workorderAdmission) Then
+                If workorderAdmission = String.Empty OrElse SilaOrderWorkflowHost.CanExecute(workorderAdmission) Then
                     Return True
                 End If
             End If
-            Return VelratoOrderWorkflowHost.CanExecute("workorders.production.access")
+            Return SilaOrderWorkflowHost.CanExecute("workorders.production.access")
         Catch
             Return False
         End Try

@@ -43,7 +43,7 @@ Partial Public Class FrmMain
         Dim documentTypeNames = New Dictionary(Of Integer, String)()
 
         If documentTypeIds.Length > 0 Then
-            Dim names = Await SilaWorkspaceReferenceCache.LoadDocumentTypeNamesAsync(
+            Dim names = Await VelratoWorkspaceReferenceCache.LoadDocumentTypeNamesAsync(
                 documentTypeIds,
                 Nothing)
             ' If the session changed during the load, the empty list is returned instead of
@@ -63,7 +63,7 @@ Partial Public Class FrmMain
                 End If
             Next
 
-            Dim sheets = Await SilaWorkspaceReferenceCache.LoadAllowedSheetsAsync(
+            Dim sheets = Await VelratoWorkspaceReferenceCache.LoadAllowedSheetsAsync(
                 documentTypeIds,
                 Nothing)
             If sessionCacheKey <> VelratoSessionContext.Current.CacheKey Then

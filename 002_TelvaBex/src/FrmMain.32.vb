@@ -6,8 +6,8 @@ Partial Public Class FrmMain
     Private Async Sub SwitchToLocalAsync()
         ' This guard blocks reentry while a switch or return is running, during coordinated
         ' startup, and after disposal.
-        If _branchSwitchBusy OrElse SilaStartupCoordinator.IsCoordinatedStartup OrElse IsDisposed Then Return
-        Dim lp As SilaBranchLocalProfile = SilaBranchProfileStore.TryLoad(BranchCompanyKey())
+        If _branchSwitchBusy OrElse VelratoStartupCoordinator.IsCoordinatedStartup OrElse IsDisposed Then Return
+        Dim lp As SilaBranchLocalProfile = VelratoBranchProfileStore.TryLoad(BranchCompanyKey())
         If lp Is Nothing Then Return
         SilaBranchStartupIdentity.RememberCurrent(lp.CompanyDatabase)
         ' The busy flag is set only after the early exits above, and the Finally block clears it
@@ -46,8 +46,8 @@ Partial Public Class FrmMain
                                                                 ' profile's DataSource after normalization blocks
                                                                 ' the switch.
                                                                 If name.Length > 0 AndAlso
-                                                                   SilaBranchProfileStore.NormalizeIdentityName(name) <>
-                                                                   SilaBranchProfileStore.NormalizeIdentityName(lp.DataSource) Then
+                                                                   VelratoBranchProfileStore.NormalizeIdentityName(name) <>
+                                                                   VelratoBranchProfileStore.NormalizeIdentityName(lp.DataSource) Then
                                                                     identityMismatch = True
                                                                 End If
                                                                 Return name
@@ -71,8 +71,8 @@ Partial Public Class FrmMain
             _branchReturnAsked = False
             SilaBranchFallback.ResetReturnCounter()
             ' Passes True with the branch profile; the return path passes False with Nothing.
-            opened = Await SilaStartupCoordinator.SwitchSessionConnection(Me, SilaBranchStartupIdentity.OnlineRegistryConnection(), lp.CompanyDatabase, Function() SilaBranchSession.LoadCenaAsync(branchConn, lp.CompanyDatabase), branchServer, True, lp)
-            If Not opened AndAlso Not IsDisposed AndAlso Not SilaStartupCoordinator.IsFinalExitRequested AndAlso Not SilaStartupCoordinator.LastSwitchMissingIdentity Then
+            opened = Await VelratoStartupCoordinator.SwitchSessionConnection(Me, SilaBranchStartupIdentity.OnlineRegistryConnection(), lp.CompanyDatabase, Function() SilaBranchSession.LoadCenaAsync(branchConn, lp.CompanyDatabase), branchServer, True, lp)
+            If Not opened AndAlso Not IsDisposed AndAlso Not VelratoStartupCoordinator.IsFinalExitRequested AndAlso Not VelratoStartupCoordinator.LastSwitchMissingIdentity Then
                 SilaOfflineDialogs.NoticeOne(Me, "العمل على الفرع", "تعذر الانتقال إلى الفرع الآن. اضغط على سطر الحالة للمحاولة مرة أخرى.", SilaOfflineDialogs.DialogIcon.Information)
             End If
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
@@ -96,21 +96,21 @@ Partial Public Class FrmMain
             ElseIf _periodicPaused Then
                 CompanyLinkChanged(Me, EventArgs.Empty)
             End If
-            ApplyBranchStatus(SilaConnectionSettings.LocalCopyActive)
+            ApplyBranchStatus(VelratoConnectionSettings.LocalCopyActive)
         End Try
     End Sub
 
     ' تحقق آمن للاتصال بالشركة دون إعادة تهيئة ودون تغيير OBJ.SQLconn أثناء النسخة.
     Private Async Sub ProbeOnlineWhileLocal()
         If _branchOnlineProbeBusy OrElse _branchSwitchBusy Then Return
-        Dim lp As SilaBranchLocalProfile = SilaConnectionSettings.LocalCopy
-        If lp Is Nothing OrElse SilaBranchSync.ReturnQuestionsOff(True, lp.CompanyDatabase) Then Return
+        Dim lp As SilaBranchLocalProfile = VelratoConnectionSettings.LocalCopy
+        If lp Is Nothing OrElse VelratoBranchSync.ReturnQuestionsOff(True, lp.CompanyDatabase) Then Return
         _branchOnlineProbeBusy = True
         Try
             Dim result As SilaBranchProbeResult = Await SilaBranchFallback.ProbeOnlineAsync(lp.CompanyDatabase, 4)
             ' The form may have closed, or the local copy may have been replaced, while the probe
             ' ran. A result for an older profile is discarded.
-            If IsDisposed OrElse Not ReferenceEquals(lp, SilaConnectionSettings.LocalCopy) Then Return
+            If IsDisposed OrElse Not ReferenceEquals(lp, VelratoConnectionSettings.LocalCopy) Then Return
             If result = SilaBranchProbeResult.Online Then
                 ' Readiness is set only when CountReturnProbe returns True. Any non-online result
                 ' clears readiness and the asked flag and hides the return option.
@@ -129,8 +129,8 @@ Partial Public Class FrmMain
 
     ' ترسل مستندات الفرع إلى الشركة ثم تفتح اتصال الشركة سحابيًا أو مباشرة وتعود إليها.
     Private Async Sub ReturnOnlineAsync()
-        If _branchSwitchBusy OrElse SilaStartupCoordinator.IsCoordinatedStartup OrElse IsDisposed Then Return
-        Dim lp As SilaBranchLocalProfile = SilaConnectionSettings.LocalCopy
+        If _branchSwitchBusy OrElse VelratoStartupCoordinator.IsCoordinatedStartup OrElse IsDisposed Then Return
+        Dim lp As SilaBranchLocalProfile = VelratoConnectionSettings.LocalCopy
         If lp Is Nothing Then Return
         _branchSwitchBusy = True
         Dim returnedFromWaitForm As Boolean
@@ -159,7 +159,7 @@ Partial Public Class FrmMain
             Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
                 returnedFromWaitForm = False
             End Try
-            Dim sendTask As Task(Of SilaBranchOutboxSendResult) = Task.Run(Function() SilaStartupCoordinator.SendQuietReturnOutbox(onlineTarget))
+            Dim sendTask As Task(Of SilaBranchOutboxSendResult) = Task.Run(Function() VelratoStartupCoordinator.SendQuietReturnOutbox(onlineTarget))
             ' WhenAny does not cancel the send. After 120 seconds the method stops waiting, but
             ' sendTask may still be running in the background.
             Dim completedTask As Task = Await Task.WhenAny(sendTask, Task.Delay(TimeSpan.FromSeconds(120)))
@@ -194,7 +194,7 @@ Partial Public Class FrmMain
                 returnConnectionString = SilaCompanyLinkState.SessionConnectionString(SilaCloudRuntime.ConnectionString(companyDb), companyDb)
                 registryConnectionString = SilaCloudRuntime.ConnectionString(SilaCloudRuntime.Profile.RegistryDatabase)
             Else
-                returnConnectionString = SilaConnectionSettings.OnlineCompanyConnectionString(companyDb, 15)
+                returnConnectionString = VelratoConnectionSettings.OnlineCompanyConnectionString(companyDb, 15)
                 registryConnectionString = SilaBranchStartupIdentity.OnlineRegistryConnection()
             End If
 
@@ -228,15 +228,15 @@ Partial Public Class FrmMain
             _branchReturnAsked = False
             _branchPending = -1
             _branchPendingStamp = Date.MinValue
-            Dim switched As Boolean = Await SilaStartupCoordinator.SwitchSessionConnection(Me, registryConnectionString, companyDb, Function() SilaBranchSession.LoadCenaAsync(returnConn, companyDb), returnedServer, False, Nothing)
+            Dim switched As Boolean = Await VelratoStartupCoordinator.SwitchSessionConnection(Me, registryConnectionString, companyDb, Function() SilaBranchSession.LoadCenaAsync(returnConn, companyDb), returnedServer, False, Nothing)
             If switched Then
                 ReapplySessionBranchIndicator()
                 ReadAnswersAfterReturn(onlineTarget)
                 Await ShowReturnedDocumentsAsync(companyDb, returnConnectionString)
-            ElseIf Not IsDisposed AndAlso Not SilaStartupCoordinator.IsFinalExitRequested Then
+            ElseIf Not IsDisposed AndAlso Not VelratoStartupCoordinator.IsFinalExitRequested Then
                 ' The session is still on the branch, so the return counter is reset and prompting
                 ' starts again from zero.
-                If SilaConnectionSettings.LocalCopyActive Then
+                If VelratoConnectionSettings.LocalCopyActive Then
                     SilaBranchFallback.ResetReturnCounter()
                     SilaOfflineDialogs.NoticeOne(Me, "العودة إلى العمل المتصل", "تعذرت العودة إلى الشركة الآن. تكمل العمل على الفرع، وسنسألك عن العودة مرة أخرى حين يستقر الاتصال.", SilaOfflineDialogs.DialogIcon.Information)
                 Else
@@ -258,7 +258,7 @@ Partial Public Class FrmMain
                 End Try
             End If
             _branchSwitchBusy = False
-            ApplyBranchStatus(SilaConnectionSettings.LocalCopyActive)
+            ApplyBranchStatus(VelratoConnectionSettings.LocalCopyActive)
         End Try
     End Sub
 

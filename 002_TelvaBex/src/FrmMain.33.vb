@@ -11,10 +11,10 @@ Partial Public Class FrmMain
 
     Private Async Sub PrivateFeaturesShown(sender As Object, e As EventArgs) Handles Me.Shown
         ' Subscribe before reloading so a change raised during the reload is not missed.
-        AddHandler SilaPrivateFeatures.Changed, AddressOf PrivateFeaturesChanged
+        AddHandler VelratoPrivateFeatures.Changed, AddressOf PrivateFeaturesChanged
         ' Show the current feature state while the reload runs.
         RefreshPrivateFeaturePresentation()
-        Await SilaPrivateFeatures.RefreshAsync()
+        Await VelratoPrivateFeatures.RefreshAsync()
     End Sub
 
 End Class

@@ -28,7 +28,7 @@ Partial Public Class FrmMain
                 [module].InvoiceProfile = VelratoWorkspaceInvoiceProfile.CreatePurchases()
                 [module].ModuleDefinition = definition
                 [module].WorkspaceRibbonCommands = commands
-                [module].CanViewAmounts = SilaSalesWorkspaceDataService.CanCurrentUserViewAmounts()
+                [module].CanViewAmounts = VelratoSalesWorkspaceDataService.CanCurrentUserViewAmounts()
                 [module].CanOpenReport = CanUseWorkspaceRibbonButton(BarFatoraHaraka)
                 [module].ReportSvgImage = BarFatoraHaraka.ImageOptions.SvgImage
                 [module].ReportCaption = BarFatoraHaraka.Caption
@@ -56,7 +56,7 @@ Partial Public Class FrmMain
                 [module].InvoiceProfile = VelratoWorkspaceInvoiceProfile.CreateStockDocuments()
                 [module].ModuleDefinition = definition
                 [module].WorkspaceRibbonCommands = commands
-                [module].CanViewAmounts = SilaSalesWorkspaceDataService.CanCurrentUserViewAmounts()
+                [module].CanViewAmounts = VelratoSalesWorkspaceDataService.CanCurrentUserViewAmounts()
                 ' Reports are off here and no ReportRequested handler is attached, so both must
                 ' change together if a report is added.
                 [module].CanOpenReport = False
@@ -104,7 +104,7 @@ Partial Public Class FrmMain
                 Dim [module] As New FrmWorkspaceManufacturing()
                 [module].ModuleDefinition = definition
                 [module].WorkspaceRibbonCommands = commands
-                [module].CanViewAmounts = SilaSalesWorkspaceDataService.CanCurrentUserViewAmounts()
+                [module].CanViewAmounts = VelratoSalesWorkspaceDataService.CanCurrentUserViewAmounts()
                 AddHandler [module].DocumentRequested, AddressOf FrmWorkspaceFatoraDocumentRequested
                 AddHandler [module].CommandRequested, AddressOf FrmWorkspaceCommandRequested
 
@@ -125,7 +125,7 @@ Partial Public Class FrmMain
                 [module].ReportSvgImage = BarQaidHaraka.ImageOptions.SvgImage
                 [module].CanOpenJournals = CanUseWorkspaceRibbonButton(BarQaidMaly)
                 [module].CanOpenReport = CanUseWorkspaceRibbonButton(BarQaidHaraka)
-                [module].CanViewAmounts = SilaJournalsWorkspaceDataService.CanCurrentUserViewAmounts()
+                [module].CanViewAmounts = VelratoJournalsWorkspaceDataService.CanCurrentUserViewAmounts()
                 AddHandler [module].JournalRequested, AddressOf FrmWorkspaceAccounting_JournalRequested
                 AddHandler [module].ReportRequested, AddressOf FrmWorkspaceAccounting_ReportRequested
                 AddHandler [module].CommandRequested, AddressOf FrmWorkspaceCommandRequested
@@ -179,7 +179,7 @@ Partial Public Class FrmMain
                 [module].ModuleDefinition = definition
                 [module].WorkspaceRibbonCommands = commands
                 [module].ModuleType = receiptProfile.ModuleType
-                [module].CanViewAmounts = TelvaBex.SilaReceiptsWorkspaceDataService.CanCurrentUserViewAmounts()
+                [module].CanViewAmounts = TelvaBex.VelratoReceiptsWorkspaceDataService.CanCurrentUserViewAmounts()
                 [module].CanOpenReport = CanUseWorkspaceRibbonButton(BarEsalHaraka)
                 [module].ReportSvgImage = BarEsalHaraka.ImageOptions.SvgImage
                 [module].ReportCaption = receiptProfile.ReportCaption
@@ -205,7 +205,7 @@ Partial Public Class FrmMain
             Function()
                 Dim [module] As New FrmWorkspaceForeignCurrency()
                 [module].ModuleDefinition = definition
-                [module].CanViewAmounts = TelvaBex.SilaReceiptsWorkspaceDataService.CanCurrentUserViewAmounts()
+                [module].CanViewAmounts = TelvaBex.VelratoReceiptsWorkspaceDataService.CanCurrentUserViewAmounts()
                 AddHandler [module].EsalRequested, AddressOf FrmWorkspaceReceipt_EsalRequested
                 AddHandler [module].CommandRequested, AddressOf FrmWorkspaceCommandRequested
 

@@ -29,9 +29,9 @@ Partial Class FrmMain
             Return False
         End If
 
-        Dim billPermission = VelratoOrderWorkflowHost.PermissionKey(billBookType, "fromorder")
+        Dim billPermission = SilaOrderWorkflowHost.PermissionKey(billBookType, "fromorder")
         ' An empty permission key means no extra workflow permission is required.
-        Return billPermission = String.Empty OrElse VelratoOrderWorkflowHost.CanExecute(billPermission)
+        Return billPermission = String.Empty OrElse SilaOrderWorkflowHost.CanExecute(billPermission)
     End Function
     Private Sub BarOrderTracking_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarOrderTrackingShra.ItemClick, BarOrderTrackingPay.ItemClick
 
@@ -52,14 +52,14 @@ Partial Class FrmMain
         Try
             marbleRuntimeEnabled = TelvaBexModule.OBJ IsNot Nothing AndAlso
                                    TelvaBexModule.OBJ.SQLconn IsNot Nothing AndAlso
-                                   VelratoMarbleRuntime.IsEnabled(TelvaBexModule.OBJ.SQLconn.ConnectionString)
+                                   SilaMarbleRuntime.IsEnabled(TelvaBexModule.OBJ.SQLconn.ConnectionString)
         Catch
             marbleRuntimeEnabled = False
         End Try
 
         Dim catalogAllowed = marbleRuntimeEnabled AndAlso VelratoPermissionEvaluator.CanExecuteLegacyField("BarItem", False)
-        Dim workerStatementAllowed = marbleRuntimeEnabled AndAlso VelratoMarbleRuntime.CanViewWages()
-        Dim settingsAllowed = marbleRuntimeEnabled AndAlso VelratoMarbleTools.AllowSettingsManagement()
+        Dim workerStatementAllowed = marbleRuntimeEnabled AndAlso SilaMarbleRuntime.CanViewWages()
+        Dim settingsAllowed = marbleRuntimeEnabled AndAlso SilaMarbleTools.AllowSettingsManagement()
 
         SetMarbleItemState(BarMarbleCatalog, catalogAllowed)
         SetMarbleItemState(BarMarbleWorkerStatement, workerStatementAllowed)
@@ -93,12 +93,12 @@ Partial Class FrmMain
     End Sub
     Private Sub BarMarbleCatalog_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) _
         Handles BarMarbleCatalog.ItemClick
-        VelratoMarbleTools.ShowCatalog(Me, 0L)
+        SilaMarbleTools.ShowCatalog(Me, 0L)
     End Sub
     Private Sub BarMarbleWorkerStatement_ItemClick(ByVal sender As Object,
                                                    ByVal e As ItemClickEventArgs) _
         Handles BarMarbleWorkerStatement.ItemClick
-        VelratoMarbleTools.ShowWorkerStatement(Me)
+        SilaMarbleTools.ShowWorkerStatement(Me)
     End Sub
     Private Sub BarMarbleSettings_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) _
         Handles BarMarbleSettings.ItemClick
@@ -108,7 +108,7 @@ Partial Class FrmMain
 
         ' Permission is checked again at click time, because it can change after the gate was
         ' applied.
-        If Not VelratoMarbleTools.AllowSettingsManagement() Then
+        If Not SilaMarbleTools.AllowSettingsManagement() Then
             XtraMessageBox.Show(Me, "عذرأ... ليـس لديك الصلاحيـات الازمـة!", "رسـالة",
                                 MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return
@@ -119,7 +119,7 @@ Partial Class FrmMain
                 dialog.ShowDialog(Me)
             End Using
         Catch ex As Exception
-            VelratoMarbleTools.ShowError(Me, ex)
+            SilaMarbleTools.ShowError(Me, ex)
         End Try
     End Sub
     Private Sub BarMarbleSlabs_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) _
@@ -143,7 +143,7 @@ Partial Class FrmMain
                 FrmSlabEditor.Open(Me, frm.ItemID, slabName)
             End Using
         Catch ex As Exception
-            VelratoMarbleTools.ShowError(Me, ex)
+            SilaMarbleTools.ShowError(Me, ex)
         End Try
     End Sub
 
@@ -244,14 +244,14 @@ Partial Class FrmMain
     Private Sub ResumeArchiveSearchQueue(ByVal sender As Object, ByVal e As EventArgs) _
         Handles Me.Shown
         Try
-            VelratoArchiveIndexRuntime.ResumeRequested(VelratoArchiveCenterRuntime.CreateStore())
+            SilaArchiveIndexRuntime.ResumeRequested(SilaArchiveCenterRuntime.CreateStore())
         Catch
         End Try
     End Sub
 
     Private Sub ApplyArchiveCenterSecurity()
         If BarArchiveCenter Is Nothing Then Return
-        SetArchiveCenterAvailability(VelratoArchiveCenterRuntime.NavigationAvailable())
+        SetArchiveCenterAvailability(SilaArchiveCenterRuntime.NavigationAvailable())
     End Sub
 
     ''' <summary>
@@ -293,7 +293,7 @@ Partial Class FrmMain
         Handles BarArchiveCenter.ItemClick
         ' Availability is checked again at click time. Only one archive window exists: an open one
         ' is restored and activated instead of creating another.
-        If Not VelratoArchiveCenterRuntime.CanOpen() Then Return
+        If Not SilaArchiveCenterRuntime.CanOpen() Then Return
         Dim existing = Application.OpenForms.OfType(Of FrmArchiveCenter)().FirstOrDefault()
         If existing IsNot Nothing Then
             If Not existing.Visible Then existing.Show()
@@ -306,7 +306,7 @@ Partial Class FrmMain
         Dim dialog As New FrmArchiveCenter()
         ' A store is created only for a new window. Show(Me) opens it modeless and owned by the
         ' main form.
-        dialog.Configure(VelratoArchiveCenterRuntime.CreateStore())
+        dialog.Configure(SilaArchiveCenterRuntime.CreateStore())
         dialog.Show(Me)
     End Sub
 
@@ -319,11 +319,11 @@ Partial Class FrmMain
         Handles Me.Shown
         ' Each install is guarded separately, so a failure in one does not skip the other.
         Try
-            VelratoGuideAttach.Install()
+            SilaGuideAttach.Install()
         Catch
         End Try
         Try
-            VelratoNumberGlobalHooks.Install()
+            SilaNumberGlobalHooks.Install()
         Catch
         End Try
     End Sub
@@ -331,7 +331,7 @@ Partial Class FrmMain
     Private Sub BarGuide_ItemClick(ByVal sender As Object,
                                    ByVal e As ItemClickEventArgs) _
         Handles BarGuide.ItemClick
-        VelratoGuideRuntime.Open(Me, Nothing, False)
+        SilaGuideRuntime.Open(Me, Nothing, False)
     End Sub
     ''' <summary>
     ''' Names match ignoring case. Derived guide entries need their own permission, and the ribbon
@@ -345,8 +345,8 @@ Partial Class FrmMain
             FirstOrDefault(Function(candidate) candidate IsNot Nothing AndAlso
                                candidate.Name.Equals(normalized,
                                StringComparison.OrdinalIgnoreCase))
-        If VelratoGuideRuntime.IsDerivedEntry(normalized) AndAlso
-           Not VelratoGuideRuntime.CanUseDerivedEntry(normalized) Then Return False
+        If SilaGuideRuntime.IsDerivedEntry(normalized) AndAlso
+           Not SilaGuideRuntime.CanUseDerivedEntry(normalized) Then Return False
         Return item IsNot Nothing AndAlso CanUseWorkspaceRibbonItem(item)
     End Function
     Friend Function OpenRibbonItemByName(ByVal itemName As String) As Boolean
@@ -358,8 +358,8 @@ Partial Class FrmMain
                                candidate.Name.Equals(normalized,
                                StringComparison.OrdinalIgnoreCase))
         If item Is Nothing Then Return False
-        If VelratoGuideRuntime.IsDerivedEntry(normalized) AndAlso
-           Not VelratoGuideRuntime.CanUseDerivedEntry(normalized) Then Return False
+        If SilaGuideRuntime.IsDerivedEntry(normalized) AndAlso
+           Not SilaGuideRuntime.CanUseDerivedEntry(normalized) Then Return False
         If Not CanUseWorkspaceRibbonItem(item) Then Return False
         ' In workspace mode the command runs through the home tab, which is ensured first.
         ' Otherwise PerformClick raises the item's ItemClick handlers.
@@ -388,7 +388,7 @@ Partial Class FrmMain
                                   String.Equals(city.Code, selectedCityCode,
                                                 StringComparison.OrdinalIgnoreCase)) Then Return
 
-        Using dialog As New FrmVelratoReligiousCitySetup(runtime)
+        Using dialog As New FrmSilaReligiousCitySetup(runtime)
             dialog.ShowDialog(Me)
         End Using
     End Sub
@@ -543,8 +543,8 @@ Partial Class FrmMain
         ' Math.Max keeps the width at 1 or more when the client area is 0, for example while
         ' minimized.
         Dim parentWidth = Math.Max(1, ClientSize.Width)
-        Dim cardSize = VelratoReligiousPanelLayoutPolicy.GetHorizontalCardSize(Me, parentWidth)
-        Dim cardMargin = VelratoReligiousPanelLayoutPolicy.GetBottomRightMargin(Me)
+        Dim cardSize = SilaReligiousPanelLayoutPolicy.GetHorizontalCardSize(Me, parentWidth)
+        Dim cardMargin = SilaReligiousPanelLayoutPolicy.GetBottomRightMargin(Me)
 
         pnlClassicReligiousHost.Size = cardSize
         ' Anchors the card to the bottom-right of SidePanelFill, clamped to the margin. For
@@ -567,7 +567,7 @@ Partial Class FrmMain
         StopReminderRuntime()
         _reminderSessionKey = VelratoSessionContext.Current.CacheKey
         _storeOrderBackgroundActive =
-            VelratoStoreOrderNotifications.CanReceive(ReminderConnectionString(),
+            SilaStoreOrderNotifications.CanReceive(ReminderConnectionString(),
                                                    VelratoWorkspaceAuthorizationService.CurrentUserNumber())
         EnableResidentTray()
         ' The timer is created once, so the Tick handler is attached only once across restarts.

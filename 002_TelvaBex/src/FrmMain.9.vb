@@ -128,7 +128,7 @@ Partial Public Class FrmMain
         If _permissionLayoutOnly Then Return page IsNot Nothing
         If page Is Nothing OrElse Not GetWorkspaceCapturedPageVisible(page) Then Return False
         If Not SecurityColumnAllowed(page.Name, True) Then Return False
-        If Not String.IsNullOrWhiteSpace(page.Name) AndAlso Not SilaModuleAccessService.PermissionAvailable(page.Name) Then Return False
+        If Not String.IsNullOrWhiteSpace(page.Name) AndAlso Not VelratoModuleAccessService.PermissionAvailable(page.Name) Then Return False
 
         ' A page must expose at least one expected command. Payroll is the one page admitted
         ' without any, through its run button and licence.

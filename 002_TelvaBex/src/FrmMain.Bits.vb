@@ -17,10 +17,10 @@ Partial Public Class FrmMain
         ' LocalCopyActive is false whenever this block runs, so the condition reduces to having a
         ' branch profile while not on the branch database. The queued call reads LocalCopyActive
         ' again because it may have changed by the time the call runs.
-        If SilaBranchProfileStore.HasAny() AndAlso
-           (Not SilaBranchMode.IsBranchDatabase OrElse SilaConnectionSettings.LocalCopyActive) _
+        If VelratoBranchProfileStore.HasAny() AndAlso
+           (Not SilaBranchMode.IsBranchDatabase OrElse VelratoConnectionSettings.LocalCopyActive) _
            AndAlso
-           Not SilaConnectionSettings.LocalCopyActive Then
+           Not VelratoConnectionSettings.LocalCopyActive Then
             ' A failure classed as a denial never offers a switch to local work.
             If Not ok AndAlso
                SilaBranchFallback.IsDenial(failure) Then Exit Sub
@@ -31,7 +31,7 @@ Partial Public Class FrmMain
             BeginInvoke(New Action(Sub()
                                        If IsDisposed OrElse Not AuthenticatedSessionInitialized Then Exit Sub
                                        If generationId <> SilaCompanyLinkState.SessionGeneration Then Exit Sub
-                                       If SilaConnectionSettings.LocalCopyActive Then
+                                       If VelratoConnectionSettings.LocalCopyActive Then
                                            OfferReturn()
                                        Else
                                            BranchOfferSwitch()
@@ -47,7 +47,7 @@ Partial Public Class FrmMain
 
     Private Sub OfferReturn()
 
-        If SilaBranchSync.ReturnQuestionsOff(SilaConnectionSettings.LocalCopyActive, BranchCompanyKey()) Then Exit Sub
+        If VelratoBranchSync.ReturnQuestionsOff(VelratoConnectionSettings.LocalCopyActive, BranchCompanyKey()) Then Exit Sub
         ' The return button is shown even when no question is asked.
         If _branchItems IsNot Nothing Then _branchItems.ShowReturn(True)
         If _branchReturnAsked OrElse _branchSwitchBusy Then Exit Sub
@@ -68,7 +68,7 @@ Partial Public Class FrmMain
 
         ' An explicit click ignores the asked-once flag and the returning-questions setting. It
         ' still refuses while documents are dirty, and says why.
-        If _branchSwitchBusy OrElse Not SilaConnectionSettings.LocalCopyActive Then Exit Sub
+        If _branchSwitchBusy OrElse Not VelratoConnectionSettings.LocalCopyActive Then Exit Sub
         If SilaBranchFallback.AnyDocumentDirty(Me) Then
             SilaOfflineDialogs.NoticeOne(Me, "العودة إلى العمل المتصل",
                                          "أغلق المستندات المفتوحة أو احفظها ثم أعد المحاولة.",
@@ -80,7 +80,7 @@ Partial Public Class FrmMain
 
     Private Sub PrivateFeaturesDisposed(sender As Object, e As EventArgs) Handles Me.Disposed
 
-        RemoveHandler SilaPrivateFeatures.Changed, AddressOf PrivateFeaturesChanged
+        RemoveHandler VelratoPrivateFeatures.Changed, AddressOf PrivateFeaturesChanged
     End Sub
 
     Private Sub PrivateFeaturesChanged(sender As Object, e As EventArgs)
@@ -129,16 +129,16 @@ Partial Public Class FrmMain
 
     Private Sub RefreshPrivateFeaturePresentation()
 
-        If Not AuthenticatedSessionInitialized OrElse SilaStartupCoordinator.IsFinalExitRequested Then Exit Sub
-        Dim eligible = SilaPrivateFeatures.IsEligible()
+        If Not AuthenticatedSessionInitialized OrElse VelratoStartupCoordinator.IsFinalExitRequested Then Exit Sub
+        Dim eligible = VelratoPrivateFeatures.IsEligible()
         ResidentStatus.Visibility = If(eligible, BarItemVisibility.Always, BarItemVisibility.Never)
         ' The fingerprint has the form "True|False|<cache key>|<stamp>". Any change in
         ' eligibility, mode, session or permissions forces a reapply.
-        Dim snapshot = eligible.ToString() & "|" & SilaMainShellModeResolver.IsWorkspaceEnabled().ToString() & "|" & VelratoSessionContext.Current.CacheKey & "|" &
+        Dim snapshot = eligible.ToString() & "|" & VelratoMainShellModeResolver.IsWorkspaceEnabled().ToString() & "|" & VelratoSessionContext.Current.CacheKey & "|" &
                        SilaPermissionEvaluator.InvalidationStamp.ToString()
         ' The refresh is skipped only when CatalogOnce is on, nothing changed and no refresh is
         ' pending.
-        If SilaStartupPerformanceSwitches.CatalogOnce AndAlso snapshot = _privatePresentationFingerprint AndAlso Not _privateShellRefreshPending Then Exit Sub
+        If VelratoStartupPerformanceSwitches.CatalogOnce AndAlso snapshot = _privatePresentationFingerprint AndAlso Not _privateShellRefreshPending Then Exit Sub
         _privatePresentationFingerprint = snapshot
         ' The shell mode is refreshed before module security is applied.
         RefreshMainShellModeFromSettings(True)
@@ -420,7 +420,7 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub ResidentStatus_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles ResidentStatus.ItemClick
-        If Not SilaPrivateFeatures.IsEligible() Then Exit Sub
+        If Not VelratoPrivateFeatures.IsEligible() Then Exit Sub
         RestoreResidentWindows()
         Using servicesForm As New FrmMainDeviceServices
             Dim owner As Form = Me
@@ -449,7 +449,7 @@ Partial Public Class FrmMain
         residentExitRequested = True
         residentAutomaticExit = automatic
         ' The flag is set before Application.Exit so that closing handlers see a final exit.
-        SilaStartupCoordinator.IsFinalExitRequested = True
+        VelratoStartupCoordinator.IsFinalExitRequested = True
         Dim completed = False
         Try
             Dim exitArgs As New CancelEventArgs
@@ -470,7 +470,7 @@ Partial Public Class FrmMain
             If Not completed AndAlso Not IsDisposed Then
                 residentExitRequested = False
                 residentAutomaticExit = False
-                SilaStartupCoordinator.IsFinalExitRequested = False
+                VelratoStartupCoordinator.IsFinalExitRequested = False
             End If
         End Try
     End Sub
@@ -542,7 +542,7 @@ Partial Public Class FrmMain
 
         If IsDisposed OrElse Disposing OrElse Not Visible OrElse Not IsHandleCreated Then Exit Sub
         If Not String.Equals(CStr(TelvaBexModule.SystemTypeName), CStr(TelvaBexModule.SilaName), StringComparison.OrdinalIgnoreCase) Then Exit Sub
-        If SilaMainShellModeResolver.Resolve() <> SilaMainShellMode.Workspace Then Exit Sub
+        If VelratoMainShellModeResolver.Resolve() <> SilaMainShellMode.Workspace Then Exit Sub
         ' An existing presentation is reused unless it has been disposed.
         If _workspaceStartupPresentation Is Nothing OrElse _workspaceStartupPresentation.IsDisposed Then
             _workspaceStartupPresentation = New VelratoWorkspaceStartupPresentation(Me)
@@ -598,7 +598,7 @@ Partial Public Class FrmMain
 
     Private Shared Sub BeginReportStudioDenialMemo()
         _reportStudioDenialMemoValue = Nothing
-        _reportStudioDenialMemoActive = SilaStartupPerformanceSwitches.CatalogOnce
+        _reportStudioDenialMemoActive = VelratoStartupPerformanceSwitches.CatalogOnce
     End Sub
 
     Private Shared Sub EndReportStudioDenialMemo()

@@ -11,7 +11,7 @@ Partial Public Class FrmMain
         If expectedCommand Is Nothing OrElse expectedCommand.SourceItem Is Nothing Then Return String.Empty
 
         Dim documentInfo = TryCast(expectedCommand.SourceItem.Tag, VelratoWorkspaceDocumentCommandInfo)
-        Dim documentType = VelratoWorkspaceDocumentCommandResolver.ResolveDocumentType(expectedCommand.SourceItem.Name, documentInfo, 0)
+        Dim documentType = SilaWorkspaceDocumentCommandResolver.ResolveDocumentType(expectedCommand.SourceItem.Name, documentInfo, 0)
         Dim allowMultiple = documentInfo IsNot Nothing AndAlso documentInfo.AllowMultiple
         Dim commandActualKey = String.Join(":", {
             expectedCommand.SourceItem.Name,
@@ -212,7 +212,7 @@ Partial Public Class FrmMain
             .Allowed = allowed,
             .Enabled = enabled,
             .DocumentInfo = documentInfo,
-            .BaseDocumentType = VelratoWorkspaceDocumentCommandResolver.ResolveDocumentType(item.Name, documentInfo, 0)
+            .BaseDocumentType = SilaWorkspaceDocumentCommandResolver.ResolveDocumentType(item.Name, documentInfo, 0)
         }
     End Function
 
@@ -236,7 +236,7 @@ Partial Public Class FrmMain
         If item Is Nothing OrElse String.IsNullOrWhiteSpace(item.Name) Then Return False
         Dim documentInfo = TryCast(item.Tag, VelratoWorkspaceDocumentCommandInfo)
         ' An item counts as a document command only when its resolved document type is above zero.
-        Return VelratoWorkspaceDocumentCommandResolver.ResolveDocumentType(item.Name, documentInfo, 0) > 0
+        Return SilaWorkspaceDocumentCommandResolver.ResolveDocumentType(item.Name, documentInfo, 0) > 0
     End Function
 
     Private Shared Function WorkspaceCatalogFallbackItemIsReportCommand(ByVal item As DevExpress.XtraBars.BarItem) As Boolean
@@ -273,7 +273,7 @@ Partial Public Class FrmMain
         If GetWorkspaceRibbonItemVisibilityForUse(item) = DevExpress.XtraBars.BarItemVisibility.Never Then Return False
         ' BarCRM bypasses the security column and license checks. This comparison is exact and
         ' case-sensitive.
-        If item.Name = "BarCRM" Then Return VelratoCrmDesktop.Available() AndAlso VelratoModuleAccessService.PermissionAvailable(item.Name)
+        If item.Name = "BarCRM" Then Return SilaCrmDesktop.Available() AndAlso VelratoModuleAccessService.PermissionAvailable(item.Name)
         If Not String.IsNullOrWhiteSpace(item.Name) AndAlso Not SecurityColumnAllowed(item.Name, True) Then Return False
         If Not String.IsNullOrWhiteSpace(item.Name) AndAlso Not VelratoModuleAccessService.PermissionAvailable(item.Name) Then Return False
         ' Any exception from the license check counts as not allowed.

@@ -105,14 +105,14 @@ Partial Public Class FrmMainDeviceServices
                 data.Problem = ex.Message
             End Try
             Try
-                data.JobsReady = SilaServiceJobRepository.Ready(companyConnection)
+                data.JobsReady = VelratoServiceJobRepository.Ready(companyConnection)
                 If data.JobsReady Then
-                    data.JobsOn = SilaServiceJobRepository.JobsSwitchOn(companyConnection)
-                    data.DeskSlimmingOn = SilaServiceJobRepository.DeskSlimmingOn(companyConnection)
-                    data.Kinds = SilaServiceJobRepository.ReadKinds(companyConnection)
-                    data.Depths = SilaServiceJobRepository.QueueDepth(companyConnection)
-                    data.WorkerAlive = SilaServiceJobRepository.IsWorkerAlive(companyConnection)
-                    data.WorkerStatus = SilaServiceJobRepository.WorkerStatusLine(companyConnection)
+                    data.JobsOn = VelratoServiceJobRepository.JobsSwitchOn(companyConnection)
+                    data.DeskSlimmingOn = VelratoServiceJobRepository.DeskSlimmingOn(companyConnection)
+                    data.Kinds = VelratoServiceJobRepository.ReadKinds(companyConnection)
+                    data.Depths = VelratoServiceJobRepository.QueueDepth(companyConnection)
+                    data.WorkerAlive = VelratoServiceJobRepository.IsWorkerAlive(companyConnection)
+                    data.WorkerStatus = VelratoServiceJobRepository.WorkerStatusLine(companyConnection)
                 End If
             Catch
             End Try
@@ -203,7 +203,7 @@ Partial Public Class FrmMainDeviceServices
                 Try
                     row.Claim = SilaMainDeviceClaimRepository.Read(config.CompanyConnectionString(row.Database))
                 Catch ex As Exception
-                    row.Problem = "تعذر فتح قاعدة الشركة: " & SilaSqlDiagnostics.Describe(ex)
+                    row.Problem = "تعذر فتح قاعدة الشركة: " & VelratoSqlDiagnostics.Describe(ex)
                 End Try
             Next
             SyncLock RegistryGate
@@ -225,9 +225,9 @@ Partial Public Class FrmMainDeviceServices
     Private Shared Function ReadServiceStatuses() As Dictionary(Of String, VelratoServiceCompanyStatus)
         Dim result As New Dictionary(Of String, VelratoServiceCompanyStatus)(StringComparer.OrdinalIgnoreCase)
         Try
-            If IO.Directory.Exists(SilaServicePaths.StatusFolder) Then
-                For Each file As String In IO.Directory.GetFiles(SilaServicePaths.StatusFolder, "company-*.json")
-                    Dim status As VelratoServiceCompanyStatus = SilaServicePaths.ReadJson(Of VelratoServiceCompanyStatus)(file)
+            If IO.Directory.Exists(VelratoServicePaths.StatusFolder) Then
+                For Each file As String In IO.Directory.GetFiles(VelratoServicePaths.StatusFolder, "company-*.json")
+                    Dim status As VelratoServiceCompanyStatus = VelratoServicePaths.ReadJson(Of VelratoServiceCompanyStatus)(file)
                     If status IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(status.Database) Then
                         result(status.Database) = status
                     End If
@@ -332,7 +332,7 @@ Partial Public Class FrmMainDeviceServices
             WorkersMemo.Text = SilaResidentServiceHost.StatusText()
         End If
         Try
-            Dim supervisor As SilaServiceSupervisorStatus = SilaServicePaths.ReadJson(Of SilaServiceSupervisorStatus)(SilaServicePaths.SupervisorStatusFile)
+            Dim supervisor As VelratoServiceSupervisorStatus = VelratoServicePaths.ReadJson(Of VelratoServiceSupervisorStatus)(VelratoServicePaths.SupervisorStatusFile)
             If supervisor IsNot Nothing Then
                 Dim extra As New List(Of String)
                 If Not String.IsNullOrWhiteSpace(supervisor.PowerLine) Then extra.Add(supervisor.PowerLine)
@@ -420,7 +420,7 @@ Partial Public Class FrmMainDeviceServices
                     depths.TryGetValue(row.Kind, pending)
                     rows.Add(New JobRow With {
                         .Kind = row.Kind,
-                        .KindCaption = SilaServiceJobKinds.ArabicCaption(row.Kind),
+                        .KindCaption = VelratoServiceJobKinds.ArabicCaption(row.Kind),
                         .Enabled = row.Enabled,
                         .IntervalText = If(row.IntervalMinutes.HasValue, row.IntervalMinutes.Value.ToString(Globalization.CultureInfo.InvariantCulture), String.Empty),
                         .AllowedHours = If(row.AllowedHourFrom.HasValue AndAlso row.AllowedHourTo.HasValue,
@@ -576,7 +576,7 @@ Partial Public Class FrmMainDeviceServices
 
     Private Sub FrmMainDeviceServices_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None Then
-            If SilaEscClose.ShouldClose(Me) Then
+            If VelratoEscClose.ShouldClose(Me) Then
                 e.Handled = True
                 Me.Close()
             End If
@@ -610,7 +610,7 @@ Partial Public Class FrmMainDeviceServices
                 Task.Run(Function() SilaMainDeviceAutoRepair.MaybeRunNow(companyConnection, registryConnection))
             End If
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmMainDeviceServices.RefreshAllAsync", "تعذر قراءة الحالة: " & ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmMainDeviceServices.RefreshAllAsync", "تعذر قراءة الحالة: " & ex.Message)
         Finally
             _busy = False
         End Try
@@ -641,16 +641,16 @@ Partial Public Class FrmMainDeviceServices
         StatusLabel.Text = "يُحفظ إعداد المعالجة…"
         Dim operation As SilaSaveStatusOperation = SaveStatus.BeginOperation()
         Dim saved As Boolean = Await Task.Run(Function()
-                                                  Dim allSaved As Boolean = SilaServiceJobRepository.SaveSwitches(companyConnection, jobsOn, deskSlimming, userId)
+                                                  Dim allSaved As Boolean = VelratoServiceJobRepository.SaveSwitches(companyConnection, jobsOn, deskSlimming, userId)
                                                   For Each save As SilaServiceJobSave In saves
                                                       ' Every kind is still saved after a failure. The
                                                       ' overall result is False if the switches or any
                                                       ' single kind failed.
-                                                      allSaved = If(Not SilaServiceJobRepository.SaveKind(companyConnection, save.Kind, save.Enabled, save.IntervalMinutes, userId), False, allSaved)
+                                                      allSaved = If(Not VelratoServiceJobRepository.SaveKind(companyConnection, save.Kind, save.Enabled, save.IntervalMinutes, userId), False, allSaved)
                                                   Next
                                                   Return allSaved
                                               End Function)
-        SilaServiceJobClient.ForgetCache()
+        VelratoServiceJobClient.ForgetCache()
         ' Cleared even when saving failed, so the refresh below reloads the stored values and
         ' discards the unsaved edits.
         _jobsDirty = False
@@ -682,7 +682,7 @@ Partial Public Class FrmMainDeviceServices
         Dim kind As String = row.Kind
         Dim caption As String = row.KindCaption
         StatusLabel.Text = "تُرسل مهمة «" & caption & "» إلى طابور الجهاز الرئيسي…"
-        Dim jobId As Long = Await Task.Run(Function() SilaServiceJobRepository.Enqueue(companyConnection, kind, String.Empty, Nothing, 1, userId, SilaMainDeviceIdentity.MachineName))
+        Dim jobId As Long = Await Task.Run(Function() VelratoServiceJobRepository.Enqueue(companyConnection, kind, String.Empty, Nothing, 1, userId, SilaMainDeviceIdentity.MachineName))
         ' Only a positive job id counts as queued.
         StatusLabel.Text = If(jobId > 0, "أُرسلت مهمة «" & caption & "» إلى الطابور (رقم " & jobId.ToString(Globalization.CultureInfo.InvariantCulture) & ").",
                               "تعذر إرسال المهمة إلى الطابور؛ أعد المحاولة أو نفّذها من شاشتها.")
@@ -712,7 +712,7 @@ Partial Public Class FrmMainDeviceServices
             End If
             StatusLabel.Text = "تم الطلب. يصبح هذا الجهاز رئيسيًا خلال دقيقة (أو فور تنحي الجهاز الحالي)."
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmMainDeviceServices.MakeMainButton_Click", "تعذر الطلب: " & ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmMainDeviceServices.MakeMainButton_Click", "تعذر الطلب: " & ex.Message)
         End Try
         ' Runs on failure too, so the company list is read fresh either way.
         ForgetRegistry()
@@ -737,7 +737,7 @@ Partial Public Class FrmMainDeviceServices
                                             End Sub
         Dim result As SilaWebProvisionResult = Nothing
         Try
-            result = Await Task.Run(Function() SilaWebServerDownloader.DownloadAndInstall(progress))
+            result = Await Task.Run(Function() VelratoWebServerDownloader.DownloadAndInstall(progress))
         Catch ex As Exception
             result = New SilaWebProvisionResult(False, "تعذر تثبيت خادم سيلا ويب: " & ex.Message)
         Finally
@@ -746,7 +746,7 @@ Partial Public Class FrmMainDeviceServices
         End Try
         If IsDisposed Then Return
         StatusLabel.Text = result.Message
-        SilaWebEvents.Add("خادم سيلا ويب: " & result.Message)
+        VelratoWebEvents.Add("خادم سيلا ويب: " & result.Message)
         Await RefreshAllAsync()
     End Sub
 
@@ -798,8 +798,8 @@ Partial Public Class FrmMainDeviceServices
             _repairBusy = False
         End Try
         If IsDisposed Then Return
-        For Each repairStep As SilaWebRepairStep In report.Steps
-            SilaWebEvents.Add("إصلاح وتشغيل: " & repairStep.Line)
+        For Each repairStep As VelratoWebRepairStep In report.Steps
+            VelratoWebEvents.Add("إصلاح وتشغيل: " & repairStep.Line)
         Next
         StatusLabel.Text = report.Summary & " " & report.SummaryLine()
         ForgetRegistry()

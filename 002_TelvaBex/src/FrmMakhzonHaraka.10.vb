@@ -48,7 +48,7 @@ Partial Public Class FrmMakhzonHaraka
             FrmReport.reciver_number = ""
             ' Prepare must run before CreateDocument so the pages are rendered with the captured
             ' number format.
-            SilaNumberOutputOnly.Prepare(report, numberFormatSnapshot, Nothing, Nothing)
+            VelratoNumberOutputOnly.Prepare(report, numberFormatSnapshot, Nothing, Nothing)
             report.CreateDocument()
 
             FrmReport.docViewer.DocumentSource = report

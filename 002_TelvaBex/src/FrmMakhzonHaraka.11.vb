@@ -28,7 +28,7 @@ Partial Public Class FrmMakhzonHaraka
         Dim sqlConnectionString As String = OBJ.SQLconn.ConnectionString
         Dim numberFormatSnapshot = VelratoNumberFormat.Capture(sqlConnectionString)
         Dim signedUserId As Long = CLng(OBJ.ToDec(User))
-        Dim authorization = SilaWorkspaceAuthorizationService.CurrentScopeIdentity()
+        Dim authorization = VelratoWorkspaceAuthorizationService.CurrentScopeIdentity()
         _reportQueryRunning = True
         ' Called after setting the flag so the command reflects the running state; Finally calls
         ' it again after clearing.
@@ -82,9 +82,9 @@ Partial Public Class FrmMakhzonHaraka
             End If
 
             WhereCond += SilaDimensionTags.ProjectCondition("b.ProjectID", ProjectID.Text)
-            WhereCond += SilaBranchScope.ReportFilter("b.BranchID", BranchID.Text)
+            WhereCond += VelratoBranchScope.ReportFilter("b.BranchID", BranchID.Text)
             WhereCond23 += SilaDimensionTags.ProjectCondition("z.ProjectID", ProjectID.Text)
-            WhereCond23 += SilaBranchScope.ReportFilter("z.BranchID", BranchID.Text)
+            WhereCond23 += VelratoBranchScope.ReportFilter("z.BranchID", BranchID.Text)
 
             If OBJ.ToDec(ItemID.Text) <> 0 Then
                 WhereCond += " AND a.ItemID=" & OBJ.ToDec(ItemID.Text)
@@ -229,7 +229,7 @@ Partial Public Class FrmMakhzonHaraka
 
             ' If the connection, user, authorization scope or permissions changed during the
             ' query, nothing is shown and nothing is logged.
-            If OBJ.SQLconn IsNot Nothing AndAlso numberFormatSnapshot.BelongsTo(OBJ.SQLconn.ConnectionString) AndAlso signedUserId = CLng(OBJ.ToDec(User)) AndAlso String.Equals(authorization, SilaWorkspaceAuthorizationService.CurrentScopeIdentity(), StringComparison.Ordinal) AndAlso SilaInventoryReportQueryPolicy.CanViewAmounts() AndAlso (activeButton IsNot ItemNotSale OrElse SilaInventoryReportQueryPolicy.CanViewCosts()) Then
+            If OBJ.SQLconn IsNot Nothing AndAlso numberFormatSnapshot.BelongsTo(OBJ.SQLconn.ConnectionString) AndAlso signedUserId = CLng(OBJ.ToDec(User)) AndAlso String.Equals(authorization, VelratoWorkspaceAuthorizationService.CurrentScopeIdentity(), StringComparison.Ordinal) AndAlso SilaInventoryReportQueryPolicy.CanViewAmounts() AndAlso (activeButton IsNot ItemNotSale OrElse SilaInventoryReportQueryPolicy.CanViewCosts()) Then
                 Dim xtraReportRptItemSale As New RptItemSale
                 xtraReportRptItemSale.DataSource = ReportQry
                 xtraReportRptItemSale.Parameters("FromDate").Value = FromDate.EditValue
@@ -247,7 +247,7 @@ Partial Public Class FrmMakhzonHaraka
 
                 ' Formatting uses the snapshot taken before the query, not the settings current
                 ' now.
-                SilaNumberOutputOnly.Prepare(xtraReportRptItemSale, numberFormatSnapshot)
+                VelratoNumberOutputOnly.Prepare(xtraReportRptItemSale, numberFormatSnapshot)
 
 
                 ' The document is built before it is handed to the viewer.

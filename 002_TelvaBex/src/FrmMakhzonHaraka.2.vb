@@ -21,11 +21,11 @@ Partial Public Class FrmMakhzonHaraka
     Private Sub RefreshManufacturingDemandCommand()
         ' Handlers can fire before these controls exist, so this exits quietly.
         If BtnManufacturingDemand Is Nothing OrElse GridView1 Is Nothing Then Exit Sub
-        Dim available As Boolean = SilaModuleAccessService.ManufacturingActivityAvailable() _
-            AndAlso SilaManufacturingDemandService.CanDisplay()
+        Dim available As Boolean = VelratoModuleAccessService.ManufacturingActivityAvailable() _
+            AndAlso VelratoManufacturingDemandService.CanDisplay()
         BtnManufacturingDemand.Visible = available
         BtnManufacturingDemand.Enabled = available AndAlso Not _reportQueryRunning _
-            AndAlso SilaManufacturingDemandService.CanCreate() _
+            AndAlso VelratoManufacturingDemandService.CanCreate() _
             AndAlso SelectedManufacturingDemandMovements().Count > 0
         ' When the command is unavailable, the grid keeps its normal selection mode.
         If Not available Then Exit Sub
@@ -36,7 +36,7 @@ Partial Public Class FrmMakhzonHaraka
         ' reasserted on every refresh.
         If Not _manufacturingSelectionMode Then
             _manufacturingSelectionMode = True
-            SilaManufacturingDemandGridSupport.ApplySelectionAppearance(GridView1)
+            VelratoManufacturingDemandGridSupport.ApplySelectionAppearance(GridView1)
         End If
     End Sub
 
@@ -86,8 +86,8 @@ Partial Public Class FrmMakhzonHaraka
             Next
         End If
 
-        If Not SilaModuleAccessService.ManufacturingActivityAvailable() _
-           OrElse Not SilaManufacturingDemandService.CanDisplay() Then Exit Sub
+        If Not VelratoModuleAccessService.ManufacturingActivityAvailable() _
+           OrElse Not VelratoManufacturingDemandService.CanDisplay() Then Exit Sub
         If e.MenuType <> GridMenuType.Row AndAlso e.MenuType <> GridMenuType.User Then Exit Sub
         Dim hit As GridHitInfo = e.HitInfo
         ' Right-clicking an unselected row adds it to the existing selection, so the command
@@ -104,7 +104,7 @@ Partial Public Class FrmMakhzonHaraka
         Dim item As New DevExpress.Utils.Menu.DXMenuItem("إنشاء مذكرة تصنيع مجمعة", AddressOf CreateManufacturingDemand) With {
             .Tag = ManufacturingDemandCommandTag,
             .BeginGroup = e.Menu.Items.Count > 0,
-            .Enabled = Not _reportQueryRunning AndAlso SilaManufacturingDemandService.CanCreate() AndAlso SelectedManufacturingDemandMovements().Count > 0
+            .Enabled = Not _reportQueryRunning AndAlso VelratoManufacturingDemandService.CanCreate() AndAlso SelectedManufacturingDemandMovements().Count > 0
         }
         item.ImageOptions.SvgImage = BtnManufacturingDemand.ImageOptions.SvgImage
         e.Menu.Items.Add(item)

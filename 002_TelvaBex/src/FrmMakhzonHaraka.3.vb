@@ -12,10 +12,10 @@ Partial Public Class FrmMakhzonHaraka
     Private Sub BtnReportMore_Click(sender As Object, e As EventArgs) Handles BtnReportMore.Click
         ' A menu command is enabled only while its button is enabled. Amount-based reports also
         ' need amount permission, and the not-sold report needs cost permission.
-        ReportActionBtnPrintGroupHaraka.Enabled = BtnPrintGroupHaraka.Enabled AndAlso VelratoInventoryReportQueryPolicy.CanViewAmounts()
-        ReportActionBtnTopItemSale.Enabled = BtnTopItemSale.Enabled AndAlso VelratoInventoryReportQueryPolicy.CanViewAmounts()
-        ReportActionBtnBottomItemSale.Enabled = BtnBottomItemSale.Enabled AndAlso VelratoInventoryReportQueryPolicy.CanViewAmounts()
-        ReportActionItemNotSale.Enabled = ItemNotSale.Enabled AndAlso VelratoInventoryReportQueryPolicy.CanViewCosts()
+        ReportActionBtnPrintGroupHaraka.Enabled = BtnPrintGroupHaraka.Enabled AndAlso SilaInventoryReportQueryPolicy.CanViewAmounts()
+        ReportActionBtnTopItemSale.Enabled = BtnTopItemSale.Enabled AndAlso SilaInventoryReportQueryPolicy.CanViewAmounts()
+        ReportActionBtnBottomItemSale.Enabled = BtnBottomItemSale.Enabled AndAlso SilaInventoryReportQueryPolicy.CanViewAmounts()
+        ReportActionItemNotSale.Enabled = ItemNotSale.Enabled AndAlso SilaInventoryReportQueryPolicy.CanViewCosts()
         ReportActionBtnRefreshItemMelsavel.Enabled = BtnRefreshItemMelsavel.Enabled
         ReportActionBtnTalabyatReport.Enabled = BtnTalabyatReport.Enabled
         ' Opens the menu at the button's top-right corner, in screen coordinates.
@@ -162,7 +162,7 @@ Partial Public Class FrmMakhzonHaraka
 
         ' An ID of zero or less means no item is chosen, so there is nothing to check.
         Dim itemIdValue = CLng(TelvaBexModule.OBJ.ToDec(ItemID.Text, Nothing))
-        If itemIdValue <= 0 OrElse VelratoItemMasterQueryHelper.MatchesItem(TelvaBexModule.OBJ.SQLconn.ConnectionString, itemIdValue, CurrentItemScope()) Then Return
+        If itemIdValue <= 0 OrElse SilaItemMasterQueryHelper.MatchesItem(TelvaBexModule.OBJ.SQLconn.ConnectionString, itemIdValue, CurrentItemScope()) Then Return
 
         ' Reached only when the chosen item falls outside the current category, group or
         ' classification scope.
@@ -182,11 +182,11 @@ Partial Public Class FrmMakhzonHaraka
             End If
 
             ' Data is protected before binding, so unprotected values are never shown.
-            VelratoInventoryReportQueryPolicy.ProtectReportData(table)
+            SilaInventoryReportQueryPolicy.ProtectReportData(table)
             GridControl1.DataSource = table
-            VelratoInventoryReportQueryPolicy.ProtectAmountColumns(GridView1)
+            SilaInventoryReportQueryPolicy.ProtectAmountColumns(GridView1)
             ' Adds the report's own price, cost and amount columns to the default protection.
-            VelratoInventoryReportQueryPolicy.ProtectAmountColumns(GridView1, "Sar", "Sum", "ItemCost", "ItemCostSum", "MetrSar", "KmiaEstelamQema")
+            SilaInventoryReportQueryPolicy.ProtectAmountColumns(GridView1, "Sar", "Sum", "ItemCost", "ItemCostSum", "MetrSar", "KmiaEstelamQema")
             Dim rowCount = If(table Is Nothing, 0, table.Rows.Count)
             ' Auto row height is costly on large results. For example, 300 rows keep it on and 301
             ' rows turn it off.

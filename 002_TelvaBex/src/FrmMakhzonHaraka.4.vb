@@ -197,7 +197,7 @@ Partial Public Class FrmMakhzonHaraka
             GridView1.Columns.ColumnByName(colItemCostSum.Name).OptionsColumn.AllowShowHide = True
         End If
 
-        Dim manufacturingSelectionActive = SilaManufacturingDemandGridSupport.SelectionActive()
+        Dim manufacturingSelectionActive = VelratoManufacturingDemandGridSupport.SelectionActive()
         colSilaMfgStatus.OptionsColumn.AllowShowHide = manufacturingSelectionActive
         colSilaMfgStatus.Visible = manufacturingSelectionActive
         ' Ordering runs after all visibility rules. The first call also attaches the column plan.
@@ -256,7 +256,7 @@ Partial Public Class FrmMakhzonHaraka
     ''' </summary>
     Private ReadOnly Property MovementLayoutVersion() As String
         Get
-            Return If(SilaManufacturingDemandGridSupport.SelectionActive(), "S-C1552", "S-C1483")
+            Return If(VelratoManufacturingDemandGridSupport.SelectionActive(), "S-C1552", "S-C1483")
         End Get
     End Property
 
@@ -315,7 +315,7 @@ Partial Public Class FrmMakhzonHaraka
         ' it is Nothing.
         If ProgDr Is Nothing OrElse ProgDr("SystemEdit_Car") <> 1 Then colCarIDNo.Visible = False
         ' Column always exists; hide it when no MFG demand rules are active.
-        If Not SilaManufacturingDemandGridSupport.SelectionActive() Then colSilaMfgStatus.Visible = False
+        If Not VelratoManufacturingDemandGridSupport.SelectionActive() Then colSilaMfgStatus.Visible = False
     End Sub
 
     ' Reproduces the legacy default visibility for older layouts.
@@ -338,7 +338,7 @@ Partial Public Class FrmMakhzonHaraka
         colMelsavel.Visible = (OBJ.ToDec(ItemID.Text, Nothing) <> 0)
         colItemID.Visible = Not colMelsavel.Visible
 
-        colSilaMfgStatus.Visible = SilaManufacturingDemandGridSupport.SelectionActive()
+        colSilaMfgStatus.Visible = VelratoManufacturingDemandGridSupport.SelectionActive()
 
         ' A missing user row shows prices here, the same as in Load.
         If IsNothing(UserDr) OrElse UserDr("ShowSarPay") <> 0 Then

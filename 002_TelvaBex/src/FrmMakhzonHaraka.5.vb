@@ -46,7 +46,7 @@ Partial Public Class FrmMakhzonHaraka
         End If
 
         Dim documentType As Integer
-        If Not VelratoInventoryReportQueryPolicy.TryReadDocumentTypeValue(DocumentTypeName.SelectedItem, documentType) Then
+        If Not SilaInventoryReportQueryPolicy.TryReadDocumentTypeValue(DocumentTypeName.SelectedItem, documentType) Then
             If TelvaBexModule.OBJ.ToDec(SheetID.Text, Nothing) > 0 Then
                 Return Nothing
             End If
@@ -66,7 +66,7 @@ Partial Public Class FrmMakhzonHaraka
         _resettingReportFilters = True
         _selectedItemCategoryID = Nothing
         TelvaBexModule.OBJ.ClearControls(Me, "CLEAR")
-        VelratoDimensionUi.ResetReportBranch(BranchID, BranchName)
+        SilaDimensionUi.ResetReportBranch(BranchID, BranchName)
         ' A disabled store combo means the store is fixed for this user, so it is saved before
         ' ClearControls and put back.
         If StopStore Then
@@ -93,10 +93,10 @@ Partial Public Class FrmMakhzonHaraka
             TreeCostName.Enabled = True
         End If
 
-        VelratoReportDimensions.ResetCostCenterFilter(TreeCostID, TreeCostName)
+        SilaReportDimensions.ResetCostCenterFilter(TreeCostID, TreeCostName)
 
         GridControl1.DataSource = Nothing
-        FromDate.EditValue = VelratoInventoryReportDateDefaults.FiscalYearStart(TelvaBexModule.ProgDr, Today)
+        FromDate.EditValue = SilaInventoryReportDateDefaults.FiscalYearStart(TelvaBexModule.ProgDr, Today)
 
         ToDate.EditValue = Today
 
@@ -147,7 +147,7 @@ Partial Public Class FrmMakhzonHaraka
         Dim Print As New PrintableComponentLink(ps)
         ps.Links.Add(Print)
         Print.Component = GridControl1
-        VelratoGridPrint.PrepareRightToLeft(Print)
+        SilaGridPrint.PrepareRightToLeft(Print)
         PreparePrintLink(Print)
         Print.RightToLeftLayout = True
         VelratoReportFrame.Apply(Print, BuildPrintFrame())
@@ -174,10 +174,10 @@ Partial Public Class FrmMakhzonHaraka
     ''' </summary>
     Private Sub GridView1_RowCountChanged(ByVal sender As Object, ByVal e As EventArgs) Handles GridView1.RowCountChanged, GridView1.ColumnFilterChanged
         Try
-            Dim dt = VelratoInventoryReportQueryPolicy.CopyFilteredRows(GridView1)
+            Dim dt = SilaInventoryReportQueryPolicy.CopyFilteredRows(GridView1)
             EnsureReportPresentation()
             If Not IsDBNull(dt) AndAlso dt.Rows.Count > 0 Then
-                _reportFooterPresenter.SetModel(VelratoInventoryReportFooterModel.FromMovementRows(dt, colSum.Visible, VelratoInventoryReportQueryPolicy.CanViewCosts()))
+                _reportFooterPresenter.SetModel(VelratoInventoryReportFooterModel.FromMovementRows(dt, colSum.Visible, SilaInventoryReportQueryPolicy.CanViewCosts()))
             Else
                 _reportFooterPresenter.Clear()
             End If
@@ -273,7 +273,7 @@ Partial Public Class FrmMakhzonHaraka
         End If
 
         Try
-            If Not VelratoItemMasterQueryHelper.MatchesItem(connectionString, selectedID, CurrentItemScope()) Then
+            If Not SilaItemMasterQueryHelper.MatchesItem(connectionString, selectedID, CurrentItemScope()) Then
                 XtraMessageBox.Show("الصنف غير متاح ضمن فلاتر الأصناف الحالية.", "اختيار الصنف", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Return False
             End If

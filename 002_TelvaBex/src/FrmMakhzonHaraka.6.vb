@@ -114,8 +114,8 @@ Partial Public Class FrmMakhzonHaraka
     Private Sub SlahiaDate_ButtonClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles SlahiaDate.ButtonClick
         ' The delete button is marked before the shared clear runs. This lets the Click handler
         ' skip the search when ConsumeDeleteButtonClick reports the mark.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ' Clearing reuses the Delete-key path. That path does nothing when the editor is in
             ' Standard text style.
             SlahiaDate_KeyDown(sender, New KeyEventArgs(Keys.Delete))
@@ -155,13 +155,13 @@ Partial Public Class FrmMakhzonHaraka
         End If
     End Sub
     Private Sub SlahiaDate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SlahiaDate.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If SlahiaDate.Properties.TextEditStyle = TextEditStyles.Standard Then Exit Sub
         SlahiaDate_ButtonClick(Nothing, Nothing)
     End Sub
     Private Sub StoreName_ButtonClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles StoreName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             StoreName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -193,13 +193,13 @@ Partial Public Class FrmMakhzonHaraka
         End If
     End Sub
     Private Sub StoreName_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles StoreName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If StoreName.Properties.TextEditStyle = TextEditStyles.Standard Then Exit Sub
         StoreName_ButtonClick(Nothing, Nothing)
     End Sub
     Private Sub TreeName_ButtonClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles TreeName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -232,7 +232,7 @@ Partial Public Class FrmMakhzonHaraka
         End If
     End Sub
     Private Sub TreeName_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TreeName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If TreeName.Properties.TextEditStyle = TextEditStyles.Standard Then Exit Sub
         TreeName_ButtonClick(Nothing, Nothing)
     End Sub
@@ -240,7 +240,7 @@ Partial Public Class FrmMakhzonHaraka
     Private Sub ItemGroup_ButtonClick(ByVal sender As Object, ByVal e As ButtonPressedEventArgs) Handles ItemGroup.ButtonClick
         ' Group and classification picking is left to the filter controller. If the controller is
         ' Nothing, only the delete mark is set.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
         If _itemFilterController IsNot Nothing Then _itemFilterController.HandleGroupButtonClick(e)
     End Sub
     Private Sub ItemGroup_EditValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ItemGroup.EditValueChanged
@@ -249,7 +249,7 @@ Partial Public Class FrmMakhzonHaraka
         ValidateSelectedItemScope()
     End Sub
     Private Sub ItemCategory_ButtonClick(ByVal sender As Object, ByVal e As ButtonPressedEventArgs) Handles ItemCategory.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
             ' Deleting a category clears both the shown path and the stored ID. The ID alone
             ' drives the filter.
             ItemCategory.Text = ""
@@ -282,13 +282,13 @@ Partial Public Class FrmMakhzonHaraka
         End If
     End Sub
     Private Sub ItemGroup_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ItemGroup.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If ItemGroup.Properties.TextEditStyle = TextEditStyles.Standard Then Exit Sub
         ItemGroup_ButtonClick(Nothing, Nothing)
     End Sub
 
     Private Sub ItemAltasnef_ButtonClick(ByVal sender As Object, ByVal e As ButtonPressedEventArgs) Handles ItemAltasnef.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
         If _itemFilterController IsNot Nothing Then _itemFilterController.HandleClassificationButtonClick(e)
     End Sub
     Private Sub ItemAltasnef_EditValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ItemAltasnef.EditValueChanged
@@ -304,14 +304,14 @@ Partial Public Class FrmMakhzonHaraka
         End If
     End Sub
     Private Sub ItemAltasnef_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ItemAltasnef.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If ItemAltasnef.Properties.TextEditStyle = TextEditStyles.Standard Then Exit Sub
         ItemAltasnef_ButtonClick(Nothing, Nothing)
     End Sub
     Private Sub GridView1_RowStyle(ByVal sender As Object, ByVal e As RowStyleEventArgs) Handles GridView1.RowStyle
         ' In manufacturing selection mode the focused-row painter takes priority. Normal
         ' highlighting applies only when it declines the row.
-        If Not _manufacturingSelectionMode OrElse Not SilaManufacturingDemandGridSupport.PaintFocusedRow(sender, GridView1, e.RowHandle, e.Appearance) Then
+        If Not _manufacturingSelectionMode OrElse Not VelratoManufacturingDemandGridSupport.PaintFocusedRow(sender, GridView1, e.RowHandle, e.Appearance) Then
             ' Highlighting is shown only while one of the two toggles is on.
             If (ChWaitHarakaOnly.IsOn = False And ChHajezHarakaOnly.IsOn = False) Then Return
             ' A negative handle is not a data row, so there is no cell to read.

@@ -75,11 +75,11 @@ Partial Public Class FrmMakhzonHaraka
 
             ' The semantic theme pass runs after the type colour for every cell, so it sees the
             ' colour just chosen.
-            SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+            VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
             If _manufacturingSelectionMode Then
                 ' Status styling runs last in manufacturing mode, so it has the final say on the
                 ' status column's appearance.
-                SilaManufacturingDemandGridSupport.StyleStatusCell(sender, GridView1, colSilaMfgStatus, e)
+                VelratoManufacturingDemandGridSupport.StyleStatusCell(sender, GridView1, colSilaMfgStatus, e)
             End If
         End If
 
@@ -88,10 +88,10 @@ Partial Public Class FrmMakhzonHaraka
     Private Sub TreeCostName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles TreeCostName.ButtonClick
         ' The delete button is routed through KeyDown with a synthetic Delete key, so clearing
         ' follows the same rules as the keyboard.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
             ' The mark lets the Click handler consume this press and exit instead of opening the
             ' search dialog.
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeCostName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -131,7 +131,7 @@ Partial Public Class FrmMakhzonHaraka
 
     Private Sub TreeCostName_Click(sender As Object, e As EventArgs) Handles TreeCostName.Click
         ' This exits when the click came from the delete button, which KeyDown already handled.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Exit Sub
         End If
 
@@ -142,8 +142,8 @@ Partial Public Class FrmMakhzonHaraka
     End Sub
 
     Private Sub DocumentTypeName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles SheetName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             DocumentTypeName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -153,7 +153,7 @@ Partial Public Class FrmMakhzonHaraka
             ' Books are limited to undeleted sheets whose document type comes from the caption
             ' shown in DocumentTypeName, plus the branch-scope condition. If DocumentTypeName
             ' changes, the chosen book is not re-checked here.
-            Dim Q As String = "SELECT SheetID AS i, SheetID AS no, SheetName AS name FROM TblSheet WHERE ISNULL(Del,0)<>1 AND DocumentType=" & SilaDocumentTypeNames.DocumentTypeSqlFromCaption(DocumentTypeName.Text) & SilaBranchScope.ViewBookCondition("BranchID") & " ORDER BY SheetName "
+            Dim Q As String = "SELECT SheetID AS i, SheetID AS no, SheetName AS name FROM TblSheet WHERE ISNULL(Del,0)<>1 AND DocumentType=" & SilaDocumentTypeNames.DocumentTypeSqlFromCaption(DocumentTypeName.Text) & VelratoBranchScope.ViewBookCondition("BranchID") & " ORDER BY SheetName "
             F.Query = Q
             F.GridView1.Columns.ColumnByName("colName").Caption = "اسـم الدفتر"
             F.Height = 400
@@ -178,7 +178,7 @@ Partial Public Class FrmMakhzonHaraka
     End Sub
 
     Private Sub DocumentTypeName_Click(sender As Object, e As EventArgs) Handles SheetName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Exit Sub
         End If
 
@@ -203,8 +203,8 @@ Partial Public Class FrmMakhzonHaraka
     End Sub
 
     Private Sub TreeName_Mandob_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles TreeName_Mandob.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeName_Mandob_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -239,7 +239,7 @@ Partial Public Class FrmMakhzonHaraka
         End If
     End Sub
     Private Sub TreeName_Mandob_Click(sender As Object, e As EventArgs) Handles TreeName_Mandob.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Exit Sub
         End If
 
@@ -249,8 +249,8 @@ Partial Public Class FrmMakhzonHaraka
     End Sub
 
     Private Sub ShippingComName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles ShippingComName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ShippingComName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -280,7 +280,7 @@ Partial Public Class FrmMakhzonHaraka
     End Sub
 
     Private Sub ShippingComName_Click(sender As Object, e As EventArgs) Handles ShippingComName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Exit Sub
         End If
 
@@ -290,8 +290,8 @@ Partial Public Class FrmMakhzonHaraka
     End Sub
 
     Private Sub GarmetraAmalName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles GarmetraAmalName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             GarmetraAmalName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -327,7 +327,7 @@ Partial Public Class FrmMakhzonHaraka
     End Sub
 
     Private Sub GarmetraAmalName_Click(sender As Object, e As EventArgs) Handles GarmetraAmalName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Exit Sub
         End If
 

@@ -76,7 +76,7 @@ Partial Public Class FrmMakhzonHaraka
 
         ' User number 0 skips this check. Any other user needs a loaded user row with a
         ' ChEditHaraka column whose value is nonzero; a missing row or column also denies.
-        If SilaWorkspaceAuthorizationService.CurrentUserNumber() <> 0 AndAlso
+        If VelratoWorkspaceAuthorizationService.CurrentUserNumber() <> 0 AndAlso
            (UserDr Is Nothing OrElse
             Not UserDr.Table.Columns.Contains("ChEditHaraka") OrElse
             OBJ.ToDec(UserDr("ChEditHaraka"), Nothing) = 0) Then
@@ -106,7 +106,7 @@ Partial Public Class FrmMakhzonHaraka
         Dim dtToDate As Date? = If(listParm(1) Is Nothing OrElse listParm(1) Is DBNull.Value, CType(Nothing, Date?), CDate(listParm(1)))
         Dim strCs As String = CStr(listParm(2))
 
-        e.Result = SilaServiceJobCalls.RebuildStockBalances(strCs, 0, dtFromDate, dtToDate)
+        e.Result = VelratoServiceJobCalls.RebuildStockBalances(strCs, 0, dtFromDate, dtToDate)
     End Sub
 
     Private Sub BackgroundWorker1_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted

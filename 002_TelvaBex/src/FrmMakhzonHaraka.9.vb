@@ -47,9 +47,9 @@ Partial Public Class FrmMakhzonHaraka
             End If
 
             qFatora += SilaDimensionTags.ProjectCondition("b.ProjectID", ProjectID.Text)
-            qFatora += SilaBranchScope.ReportFilter("b.BranchID", BranchID.Text)
+            qFatora += VelratoBranchScope.ReportFilter("b.BranchID", BranchID.Text)
             qFatora_LastMnfa += SilaDimensionTags.ProjectCondition("z.ProjectID", ProjectID.Text)
-            qFatora_LastMnfa += SilaBranchScope.ReportFilter("z.BranchID", BranchID.Text)
+            qFatora_LastMnfa += VelratoBranchScope.ReportFilter("z.BranchID", BranchID.Text)
 
             If TelvaBexModule.OBJ.ToDec(ItemID.Text) <> 0 Then
                 qFatora &= " AND a.ItemID=" & TelvaBexModule.OBJ.ToDec(ItemID.Text)
@@ -353,7 +353,7 @@ Partial Public Class FrmMakhzonHaraka
             ' Checks whether the optional waste column exists before referencing it. Any failure
             ' simply leaves document names without the waste suffix.
             Try
-                Dim movementStatusTable As DataTable = Await SilaReadOnlyDataLoader.GetCachedDataTableAsync(
+                Dim movementStatusTable As DataTable = Await VelratoReadOnlyDataLoader.GetCachedDataTableAsync(
                     "Static.TblFatoraHaraka.WasteOfIDNumber",
                     "SELECT CASE WHEN COL_LENGTH(N'dbo.TblFatoraHaraka',N'WasteOfIDNumber') IS NULL THEN 0 ELSE 1 END AS Ready", 30, CancellationToken.None)
                 If movementStatusTable IsNot Nothing AndAlso movementStatusTable.Rows.Count = 1 AndAlso TelvaBexModule.OBJ.ToDec(movementStatusTable.Rows(0)("Ready")) = 1D Then
@@ -365,19 +365,19 @@ Partial Public Class FrmMakhzonHaraka
                 movementStatusSelect = ""
             End Try
 
-            Dim selectionIsActive As Boolean = SilaManufacturingDemandGridSupport.SelectionActive
+            Dim selectionIsActive As Boolean = VelratoManufacturingDemandGridSupport.SelectionActive
             Dim manufacturingCoverageSelect As String = ""
             Dim manufacturingCoverageJoin As String = ""
             ' Coverage columns are added only when a demand selection is active and the link table
             ' exists. A failed check drops them instead of failing the report.
             If selectionIsActive Then
                 Try
-                    Dim tableExists As DataTable = Await SilaReadOnlyDataLoader.GetCachedDataTableAsync(
+                    Dim tableExists As DataTable = Await VelratoReadOnlyDataLoader.GetCachedDataTableAsync(
                     "Static.TblManufacturingDemandLink.Exists",
                     "SELECT CASE WHEN OBJECT_ID(N'dbo.TblManufacturingDemandLink',N'U') IS NULL THEN 0 ELSE 1 END AS Ready", 30, CancellationToken.None)
                     If tableExists IsNot Nothing AndAlso tableExists.Rows.Count = 1 AndAlso TelvaBexModule.OBJ.ToDec(tableExists.Rows(0)("Ready")) = 1D Then
-                        manufacturingCoverageSelect = SilaManufacturingDemandGridSupport.MovementCoverageColumnsSql
-                        manufacturingCoverageJoin = SilaManufacturingDemandGridSupport.MovementCoverageJoinSql("a")
+                        manufacturingCoverageSelect = VelratoManufacturingDemandGridSupport.MovementCoverageColumnsSql
+                        manufacturingCoverageJoin = VelratoManufacturingDemandGridSupport.MovementCoverageJoinSql("a")
                     End If
                 Catch
                     manufacturingCoverageSelect = ""
@@ -402,7 +402,7 @@ Partial Public Class FrmMakhzonHaraka
 
             ' Melsavel=0.000 is a placeholder for the running balance filled in later. The coverage
             ' join must sit between the FROM joins and the WHERE clause.
-            Dim TableAltkfa As DataTable = Await SilaReadOnlyDataLoader.ExecuteDataTableAsync(
+            Dim TableAltkfa As DataTable = Await VelratoReadOnlyDataLoader.ExecuteDataTableAsync(
         "SELECT " &
         UnitNameSelect &
         " ISNULL(a.ItemName, c.ItemName) AS ItemName,  c.ItemCode AS ItemCode,  ISNULL(c.DefultItemBarcode, N'') AS ItemCardBarcode,  ISNULL(c.ItemAlwasf, N'') AS ItemCardAlwasf,  ISNULL(c.ItemSecondName, N'') AS ItemCardSecondName,  ISNULL(c.ItemPartNumber, N'') AS ItemCardPartNumber,  ISNULL(c.ItemModel, N'') AS ItemCardModel,  ISNULL(c.ItemMadeYear, N'') AS ItemCardMadeYear,  ISNULL(c.ItemStoreName, N'') AS ItemCardStoreNote,  ISNULL(c.ItemAlraqmAltejary, N'') AS ItemCardTradeNo, " &
@@ -418,14 +418,14 @@ Partial Public Class FrmMakhzonHaraka
         "DATEADD(SECOND, DATEDIFF(SECOND, 0, b.SaveTime), CAST(b.DocumentDate AS DATETIME)) AS DocumentDateTime  " &
         manufacturingCoverageSelect &
         SolteNixSelect & qFatoraSelect & manufacturingCoverageJoin & qFatoraWhere &
-        " ORDER BY " & SilaInventoryValuationOrder.BuildSql(TelvaBexModule.OBJ.SQLconn.ConnectionString, "b", "a"), p, 60)
+        " ORDER BY " & VelratoInventoryValuationOrder.BuildSql(TelvaBexModule.OBJ.SQLconn.ConnectionString, "b", "a"), p, 60)
 
             If searchVersion <> _searchVersion OrElse IsDisposed Then
                 Return False
             End If
 
             If selectionIsActive Then
-                SilaManufacturingDemandGridSupport.ApplyMovementStatus(TableAltkfa)
+                VelratoManufacturingDemandGridSupport.ApplyMovementStatus(TableAltkfa)
             End If
 
             ' Hidden amounts are read only in a restricted session with a single item chosen. They
@@ -433,7 +433,7 @@ Partial Public Class FrmMakhzonHaraka
             Dim canReadHiddenAmounts = SilaDocumentClassification.IsRestrictedSession() AndAlso TelvaBexModule.OBJ.ToDec(ItemID.Text) <> 0
 
             If canReadHiddenAmounts Then
-                Dim sumTable As DataTable = Await SilaReadOnlyDataLoader.ExecuteBusinessDataTableAsync(
+                Dim sumTable As DataTable = Await VelratoReadOnlyDataLoader.ExecuteBusinessDataTableAsync(
             "SELECT ISNULL(SUM(a.KmiaShra),0) AS KmiaShra, ISNULL(SUM(a.KmiaPay),0) AS KmiaPay" & fullqFatora, p, 60)
 
                 If searchVersion <> _searchVersion OrElse IsDisposed Then
@@ -482,8 +482,8 @@ Partial Public Class FrmMakhzonHaraka
                     ' In a restricted session the opening balance goes through the business loader
                     ' so it includes the same hidden amounts added above.
                     Tablerased = Await If(canReadHiddenAmounts,
-                    SilaReadOnlyDataLoader.ExecuteBusinessDataTableAsync(qselectMelsavel, p, 60),
-                    SilaReadOnlyDataLoader.ExecuteDataTableAsync(qselectMelsavel, p, 60))
+                    VelratoReadOnlyDataLoader.ExecuteBusinessDataTableAsync(qselectMelsavel, p, 60),
+                    VelratoReadOnlyDataLoader.ExecuteDataTableAsync(qselectMelsavel, p, 60))
 
                     If searchVersion <> _searchVersion OrElse IsDisposed Then
                         Return False
@@ -508,13 +508,13 @@ Partial Public Class FrmMakhzonHaraka
                     ' or when the balance is non-zero. An item that has never moved gets no
                     ' opening row.
                     If selectedItemHasMovement = True OrElse openingBalanceKmia <> 0 Then
-                        SilaInventoryMovementReportHelper.InsertOpeningBalanceRow(TableAltkfa, openingBalanceKmia)
+                        VelratoInventoryMovementReportHelper.InsertOpeningBalanceRow(TableAltkfa, openingBalanceKmia)
                     End If
                 End If
 
                 ' This must run after the opening row is inserted, so the running balance starts
                 ' from it. It also relies on the ORDER BY of the main query.
-                SilaInventoryMovementReportHelper.RecalculateRunningBalanceForUnit(TableAltkfa, unitKmia)
+                VelratoInventoryMovementReportHelper.RecalculateRunningBalanceForUnit(TableAltkfa, unitKmia)
 
             Else
                 If ChReportWithBigUnity.Checked Then
@@ -527,7 +527,7 @@ Partial Public Class FrmMakhzonHaraka
             BindReportGrid(TableAltkfa)
 
             If selectionIsActive Then
-                ShowManufacturingNote(SilaManufacturingDemandGridSupport.LastManufacturedLine(TableAltkfa))
+                ShowManufacturingNote(VelratoManufacturingDemandGridSupport.LastManufacturedLine(TableAltkfa))
             End If
 
             _appliedReportFilterTitle = appliedFilterTitle

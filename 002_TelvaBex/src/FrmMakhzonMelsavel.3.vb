@@ -31,7 +31,7 @@ Partial Public Class FrmMakhzonMelsavel
                 If row IsNot Nothing Then rows.Add(row)
             Next
             ' Value totals appear only when the value column is shown and the user may view costs.
-            _reportFooterPresenter.SetModel(SilaInventoryReportFooterModel.FromBalanceRows(rows, colItemQema.Visible AndAlso SilaInventoryReportQueryPolicy.CanViewCosts()))
+            _reportFooterPresenter.SetModel(VelratoInventoryReportFooterModel.FromBalanceRows(rows, colItemQema.Visible AndAlso SilaInventoryReportQueryPolicy.CanViewCosts()))
         Finally
             _updatingBalanceFooter = False
         End Try
@@ -40,7 +40,7 @@ Partial Public Class FrmMakhzonMelsavel
         RefreshBalanceFooter()
     End Sub
     Private Sub BtnReportMore_Click(sender As Object, e As EventArgs) Handles BtnReportMore.Click
-        Dim userNumber As Decimal = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim userNumber As Decimal = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         ' Computed once and shared by the balance and expiry refresh actions.
         Dim threadChildMutationAllowed As Boolean = FrmItem.IsItemChildMutationAllowed(userNumber, TelvaBexModule.UserDr, False)
 

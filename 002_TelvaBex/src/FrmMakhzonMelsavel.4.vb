@@ -283,7 +283,7 @@ Partial Public Class FrmMakhzonMelsavel
         ColumnPlan().PreparePrint(compositeLink)
         compositeLink.RightToLeftLayout = True
         ' The frame is applied last, after the column layout is prepared.
-        SilaReportFrame.Apply(compositeLink, BuildPrintFrame(company))
+        VelratoReportFrame.Apply(compositeLink, BuildPrintFrame(company))
         ps.ExportOptions.PrintPreview.DefaultFileName = "قيمة المخزون حسب " & ReportType.Text
 
         Return compositeLink
@@ -409,7 +409,7 @@ Partial Public Class FrmMakhzonMelsavel
 
     Private Function AllowInventoryMaintenance() As Boolean
         ' The denial message appears only when the check fails. Callers stop on False.
-        If FrmItem.IsItemChildMutationAllowed(SilaWorkspaceAuthorizationService.CurrentUserNumber(), UserDr, False) Then Return True
+        If FrmItem.IsItemChildMutationAllowed(VelratoWorkspaceAuthorizationService.CurrentUserNumber(), UserDr, False) Then Return True
 
         XtraMessageBox.Show("ليس لديك صلاحية تعديل بيانات الأصناف.", "الصلاحيات",
                             MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -431,7 +431,7 @@ Partial Public Class FrmMakhzonMelsavel
     ' Rebuild the stock balances on a BackgroundWorker so the form stays responsive.
     Private Sub BackgroundWorker1_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) _
         Handles BackgroundWorker1.DoWork
-        e.Result = SilaServiceJobCalls.RebuildStockBalances(CStr(e.Argument), 0, Nothing, Nothing)
+        e.Result = VelratoServiceJobCalls.RebuildStockBalances(CStr(e.Argument), 0, Nothing, Nothing)
     End Sub
 
     Private Sub BackgroundWorker1_RunWorkerCompleted(sender As Object,

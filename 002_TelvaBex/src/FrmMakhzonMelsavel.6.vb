@@ -175,7 +175,7 @@ Partial Public Class FrmMakhzonMelsavel
                     CommandText &= ", (SELECT TOP(1) lp.ItemCost FROM TblFatoraHaraka lp JOIN TblFatora lf ON lf.FatoraID=lp.FatoraID AND lf.DocumentType=lp.DocumentType JOIN TblSheet ls ON ls.SheetID=lp.DocumentType WHERE lp.ItemID=a.ItemID AND lp.StoreID=b.StoreID AND ls.DocumentType=2 AND ISNULL(lp.KmiaShra,0)>0 AND ISNULL(lf.DocumentWait,0)<>1 AND ISNULL(lf.Del,0)<>1 ORDER BY lf.DocumentDate DESC, lp.IDNumber DESC) AS LastStorePurchaseCost"
                 End If
                 If FromSlahiaDate.EditValue Is Nothing AndAlso ToSlahiaDate.EditValue Is Nothing Then
-                    Dim CurrItemDT As DataTable = Await SilaReadOnlyDataLoader.ExecuteDataTableAsync("SELECT ROW_NUMBER() OVER (order by IDNumber) AS IDNumber, " & SlahiaDateItem & GhyrMot7aq2 & CommandText &
+                    Dim CurrItemDT As DataTable = Await VelratoReadOnlyDataLoader.ExecuteDataTableAsync("SELECT ROW_NUMBER() OVER (order by IDNumber) AS IDNumber, " & SlahiaDateItem & GhyrMot7aq2 & CommandText &
                                                                                         " FROM TblItem a JOIN TblStoreItem b ON  a.ItemId=b.ItemID LEFT JOIN TblCurrency d ON a.ItemCurrID = d.CurrID WHERE a.Del<>1 " &
                                                                                         StoreFilter & strfilter & " ORDER BY a.ItemID", parameters, 60, Nothing)
                     DT = CurrItemDT
@@ -183,7 +183,7 @@ Partial Public Class FrmMakhzonMelsavel
                     ' is hidden.
                     DirectCast(GridView1.Columns.ColumnByName(colSlahiaDate.Name), GridColumn).Visible = False
                 Else
-                    Dim CurrItemDT As DataTable = Await SilaReadOnlyDataLoader.ExecuteDataTableAsync("SELECT ROW_NUMBER() OVER (order by IDNumber) AS IDNumber,  " & SlahiaDateItem & GhyrMot7aq2 & CommandText &
+                    Dim CurrItemDT As DataTable = Await VelratoReadOnlyDataLoader.ExecuteDataTableAsync("SELECT ROW_NUMBER() OVER (order by IDNumber) AS IDNumber,  " & SlahiaDateItem & GhyrMot7aq2 & CommandText &
                                                                                         " FROM TblItem a JOIN TblSlahiaDate b ON a.ItemID=b.ItemID LEFT JOIN TblCurrency d " &
                                                                                         "ON a.ItemCurrID = d.CurrID WHERE a.Del<>1 " & FilterDate & StoreFilter &
                                                                                         strfilter & " ORDER BY a.ItemID", parameters, 60, Nothing)
@@ -202,8 +202,8 @@ Partial Public Class FrmMakhzonMelsavel
                 ' Each row is tested against its own ItemMelsavelLow.
                 For index = DT.Rows.Count - 1 To 0 Step -1
                     Dim row = DT.Rows(index)
-                    Dim balanceValue = SilaInventoryReportFooterModel.ToDecimalSafe(row("ItemMelsavel"))
-                    Dim lowValue = SilaInventoryReportFooterModel.ToDecimalSafe(row("ItemMelsavelLow"))
+                    Dim balanceValue = VelratoInventoryReportFooterModel.ToDecimalSafe(row("ItemMelsavel"))
+                    Dim lowValue = VelratoInventoryReportFooterModel.ToDecimalSafe(row("ItemMelsavelLow"))
                     If Not SilaInventoryReportQueryPolicy.MatchesBalance(balanceValue, selectedBalanceIndex, balanceThreshold, lowValue) Then row.Delete()
                 Next
                 DT.AcceptChanges()

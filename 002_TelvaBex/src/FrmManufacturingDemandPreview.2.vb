@@ -17,7 +17,7 @@ Partial Public Class FrmManufacturingDemandPreview
             ' User choices carry over only when the mode is unchanged; switching mode starts from
             ' the service defaults.
             Dim previous = If(_preview IsNot Nothing AndAlso _preview.Mode = mode, _preview.Rows.ToList(), New List(Of SilaManufacturingDemandRow)())
-            Dim result = SilaManufacturingDemandService.Preview(_connectionString, _selection, mode, Convert.ToDateTime(_cutoffDate.EditValue).Date, maps)
+            Dim result = VelratoManufacturingDemandService.Preview(_connectionString, _selection, mode, Convert.ToDateTime(_cutoffDate.EditValue).Date, maps)
             result.AllocationMode = CType(Math.Max(0, _allocationMode.SelectedIndex), SilaInvoiceExpenseAllocationMode)
             For Each row In result.Rows
                 ' Rows are matched by ItemID; a duplicate ItemID in the earlier rows makes
@@ -59,7 +59,7 @@ Partial Public Class FrmManufacturingDemandPreview
             _previewError = ex.Message
             ' When an earlier preview exists, UpdateStatus in Finally replaces this text with the
             ' raw message held in _previewError.
-            _status.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmManufacturingDemandPreview.ReloadPreview", ex.Message)
+            _status.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmManufacturingDemandPreview.ReloadPreview", ex.Message)
         Finally
             _filling = False
             _busy = False
@@ -83,8 +83,8 @@ Partial Public Class FrmManufacturingDemandPreview
         If args.Column.FieldName <> "Status" OrElse _preview Is Nothing Then Return
         Dim row = TryCast(_productsView.GetRow(args.RowHandle), SilaManufacturingDemandRow)
         If row IsNot Nothing AndAlso Not row.HasRecipe Then _
-            args.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetAccentTextColor(SilaWorkspaceThemeHelper.WindowColor,
-                                                                                    SilaWorkspaceThemeHelper.WarningColor)
+            args.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetAccentTextColor(VelratoWorkspaceThemeHelper.WindowColor,
+                                                                                    VelratoWorkspaceThemeHelper.WarningColor)
     End Sub
 
     Private Sub BuildReturnTable()
@@ -200,10 +200,10 @@ Partial Public Class FrmManufacturingDemandPreview
         Try
             ' Units differ per item, so the list is reloaded for the focused row. On failure the
             ' edit is cancelled.
-            _unitEditor.DataSource = SilaManufacturingDemandService.LoadUnits(_connectionString, row.ItemID)
+            _unitEditor.DataSource = VelratoManufacturingDemandService.LoadUnits(_connectionString, row.ItemID)
         Catch ex As Exception
             args.Cancel = True
-            _status.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmManufacturingDemandPreview.ProductShowingEditor", ex.Message)
+            _status.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmManufacturingDemandPreview.ProductShowingEditor", ex.Message)
         End Try
     End Sub
 
@@ -302,7 +302,7 @@ Partial Public Class FrmManufacturingDemandPreview
             If _productionDate.EditValue Is Nothing Then Throw New ArgumentException("حدد تاريخ الإنتاج.")
             ' The store is written into the preview because CreateDraft reads it from there.
             _preview.RawStoreID = Convert.ToInt64(_rawStore.EditValue)
-            Dim created = SilaManufacturingDemandService.CreateDraft(_connectionString, _preview,
+            Dim created = VelratoManufacturingDemandService.CreateDraft(_connectionString, _preview,
                 Convert.ToInt64(_book.EditValue), Convert.ToDateTime(_productionDate.EditValue).Date)
             _createdInvoiceID = created.FatoraID
             _createdSheetID = created.DocumentType

@@ -335,7 +335,7 @@ Partial Public Class FrmMarbleCatalog
                     row("CategoryEdited") = True
                     ' CategoryText is recomputed from the trimmed category together with the
                     ' service name, so it stays consistent with what the user typed.
-                    row("CategoryText") = VelratoMarbleCategories.Effective(c, Txt(row("ServiceName")))
+                    row("CategoryText") = SilaMarbleCategories.Effective(c, Txt(row("ServiceName")))
                 Finally
                     _binding = False
                 End Try

@@ -515,7 +515,7 @@ Partial Public Class FrmMarbleCatalog
             GridViewServices.SetRowCellValue(newRow, colServiceName, card.ServiceName)
             GridViewServices.SetRowCellValue(newRow, colSalesUnit, CInt(card.SalesUnit))
             GridViewServices.SetRowCellValue(newRow, colSellingPrice, card.SellingPrice)
-            GridViewServices.SetRowCellValue(newRow, colCategory, VelratoMarbleCategories.Effective("", card.ServiceName))
+            GridViewServices.SetRowCellValue(newRow, colCategory, SilaMarbleCategories.Effective("", card.ServiceName))
             GridViewServices.SetRowCellValue(newRow, colAddedAt, Date.Now)
         Finally
             _binding = False

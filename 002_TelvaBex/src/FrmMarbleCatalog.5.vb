@@ -5,7 +5,7 @@ Imports DevExpress.XtraGrid.Columns
 Imports DevExpress.XtraGrid.Views.Base
 Imports DevExpress.XtraGrid.Views.Grid
 Imports Zaldator
-Imports TelvaBex.SilaMarbleMath
+Imports TelvaBex.VelratoMarbleMath
 
 Partial Public Class FrmMarbleCatalog
     Inherits XtraForm
@@ -166,7 +166,7 @@ Partial Public Class FrmMarbleCatalog
                     ' wage unit only for Value-kind rates and DBNull otherwise; the fifth always
                     ' holds the raw unit.
                     _rates.Rows.Add(rate.ServiceItemID, rate.TechnicianTreeID,
-                                    If(_allowWages, SilaMarbleMath.RateText(rate.WageKind, rate.WageRate), ""),
+                                    If(_allowWages, VelratoMarbleMath.RateText(rate.WageKind, rate.WageRate), ""),
                                     If(isValue, CObj(CInt(rate.WageUnit)), DBNull.Value),
                                     CInt(rate.WageUnit), rate.Enabled, 0, "", 0)
                     ' The technician lookup table gets a row only for a technician not already

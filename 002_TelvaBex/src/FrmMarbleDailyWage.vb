@@ -30,14 +30,14 @@ Public Class FrmMarbleDailyWage
         ' A Nothing catalog becomes an empty one, so later lookups find no technicians.
         _catalog = If(catalog, New VelratoMarbleCatalog())
         _authorized = authorized
-        _scope = SilaWorkspaceAuthorizationService.CurrentScopeIdentity()
+        _scope = VelratoWorkspaceAuthorizationService.CurrentScopeIdentity()
         BtnSave.Visible = authorized
         GroupData.Enabled = authorized
 
         ' Configure may run more than once, but the classification binding is attached only once.
         If Not _classificationAttached Then
             _classificationAttached = True
-            SilaDocumentClassificationBinding.Attach(
+            VelratoDocumentClassificationBinding.Attach(
                 Me,
                 ClassificationEditor,
                 Function() New VelratoDocumentClassificationIdentity("journal", 0L, 0L),
@@ -60,7 +60,7 @@ Public Class FrmMarbleDailyWage
     Private Sub WorkerButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) _
         Handles WorkerName.ButtonClick
         If e.Button.Kind = DevExpress.XtraEditors.Controls.ButtonPredefines.Delete Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             WorkerID.Text = ""
             WorkerName.Text = ""
             Return
@@ -157,7 +157,7 @@ Public Class FrmMarbleDailyWage
     Private Sub FormKeys(sender As Object, e As Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         If _busy OrElse _lookupOpen Then Return
         If e.KeyCode = Windows.Forms.Keys.Escape AndAlso e.Modifiers = Windows.Forms.Keys.None AndAlso
-           SilaEscClose.ShouldClose(Me) Then
+           VelratoEscClose.ShouldClose(Me) Then
             CloseFromEsc()
             e.Handled = True
         ElseIf e.Control AndAlso e.KeyCode = Windows.Forms.Keys.Enter Then
@@ -170,7 +170,7 @@ Public Class FrmMarbleDailyWage
         If _busy OrElse Not _authorized OrElse SaveDailyWageAsync Is Nothing Then Return
         ' Compares against the scope captured in Configure, so a changed company or session blocks
         ' posting until the dialog is reopened.
-        If _scope <> SilaWorkspaceAuthorizationService.CurrentScopeIdentity() Then
+        If _scope <> VelratoWorkspaceAuthorizationService.CurrentScopeIdentity() Then
             XtraMessageBox.Show(Me, "تغيّرت الشركة أو صلاحيات الجلسة. افتح اليومية من جديد.", "يومية الفني",
                                 Windows.Forms.MessageBoxButtons.OK,
                                 Windows.Forms.MessageBoxIcon.Information)
@@ -225,7 +225,7 @@ Public Class FrmMarbleDailyWage
             End If
             ' If the form went away or the company or session changed during the await, return
             ' without setting SavedResult or DialogResult.
-            If IsDisposed OrElse Disposing OrElse _scope <> SilaWorkspaceAuthorizationService.CurrentScopeIdentity() Then Return
+            If IsDisposed OrElse Disposing OrElse _scope <> VelratoWorkspaceAuthorizationService.CurrentScopeIdentity() Then Return
             SaveStatus.ReportSaved(operation, "تم الحفظ")
             _savedResult = saved
             ' Cleared before Close because ClosingGuard cancels any close while _busy is set.

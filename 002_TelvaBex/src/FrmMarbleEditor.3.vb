@@ -55,7 +55,7 @@ Partial Public Class FrmMarbleEditor
     ' لون الصف النشط: نسبة خفيفة من لون النجاح فوق خلفية النافذة.
     Friend ReadOnly Property CurrentLineTint As Color
         Get
-            Return SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor, SilaWorkspaceThemeHelper.SuccessColor, 0.1F)
+            Return VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, VelratoWorkspaceThemeHelper.SuccessColor, 0.1F)
         End Get
     End Property
 
@@ -73,7 +73,7 @@ Partial Public Class FrmMarbleEditor
         If catalog Is Nothing Then Throw New ArgumentNullException(NameOf(catalog))
 
         _catalog = catalog
-        _scope = SilaWorkspaceAuthorizationService.CurrentScopeIdentity()
+        _scope = VelratoWorkspaceAuthorizationService.CurrentScopeIdentity()
         _showWages = showWages
         _showSalePrices = SilaMarbleRuntime.CanViewSalePrices()
         colSellingPrice.Visible = _showSalePrices
@@ -195,7 +195,7 @@ Partial Public Class FrmMarbleEditor
         ' Area shows only when dimensions validate and both length and width are positive,
         ' otherwise a dash; "0.###" keeps at most three decimals, so 0.3333 shows as "0.333".
         row("AreaText") = If(ValidateDraftDimensions(d, False) AndAlso d.LengthCm > 0 AndAlso d.WidthCm > 0,
-                             SilaMarbleMath.Area(d.LengthCm, d.WidthCm, d.PieceCount).ToString("0.###", CultureInfo.CurrentCulture), "—")
+                             VelratoMarbleMath.Area(d.LengthCm, d.WidthCm, d.PieceCount).ToString("0.###", CultureInfo.CurrentCulture), "—")
         ' A null parcel reference is stored as an empty string.
         row("ParcelReference") = If(d.ParcelReference, "")
         Dim n = 0

@@ -69,7 +69,7 @@ Partial Public Class FrmMarbleEditor
         CutLayout.ColumnStyles(9).Width = If(_showWages, 66.0F, 0.0F)
         CutLayout.ColumnStyles(10).Width = If(_showWages, 80.0F, 0.0F)
 
-        CutNote.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetMutedTextColor(SilaWorkspaceThemeHelper.WindowColor)
+        CutNote.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetMutedTextColor(VelratoWorkspaceThemeHelper.WindowColor)
         CutNote.Appearance.Options.UseForeColor = True
 
         ApplyCutForCurrentLine()
@@ -220,7 +220,7 @@ Partial Public Class FrmMarbleEditor
         LblCutEdges.Visible = edgesNow : CutEdgesBox.Visible = edgesNow
         CutLayout.ColumnStyles(6).Width = If(edgesNow, 46.0F, 0.0F)
         CutLayout.ColumnStyles(7).Width = If(edgesNow, 76.0F, 0.0F)
-        CutEdgesBox.Text = If(edgesNow, SilaMarbleMath.EdgeText(_cutEdges), "")
+        CutEdgesBox.Text = If(edgesNow, VelratoMarbleMath.EdgeText(_cutEdges), "")
 
         Dim manBox = hasShape AndAlso cutKind = SilaMarbleRateKind.Value
         CutManualQuantity.Visible = manBox AndAlso Not manual
@@ -241,10 +241,10 @@ Partial Public Class FrmMarbleEditor
             If Not hasShape OrElse manual Then
                 Me.CutRate.Text = "" : CutAmount.Text = ""
             ElseIf cutKind = SilaMarbleRateKind.Percent Then
-                Me.CutRate.Text = SilaMarbleMath.RateText(cutKind, cutRate).Replace("%", " %")
+                Me.CutRate.Text = VelratoMarbleMath.RateText(cutKind, cutRate).Replace("%", " %")
                 CutAmount.Text = Me.CutRate.Text & " من صافي السطر"
             Else
-                Me.CutRate.Text = SilaMarbleMath.RateText(cutKind, cutRate)
+                Me.CutRate.Text = VelratoMarbleMath.RateText(cutKind, cutRate)
                 ' An amount is shown only with a positive exchange rate and a positive quantity.
                 If DocumentExchangeRate > 0D AndAlso pv > 0D Then
                     _cutPreviewBase = pvBase
@@ -513,9 +513,9 @@ Partial Public Class FrmMarbleEditor
         BtnSketchNotes.Enabled = sized
         BtnSketchNotes.ToolTip = If(sized, "ملاحظات مرسومة على القطعة تظهر في ورقة التشغيل — أو انقر القطعة مرتين", "اكتب الطول والعرض أولًا")
         If String.IsNullOrWhiteSpace(markup) Then Return 0
-        Dim parsed As SilaMarbleSketchMarkup = Nothing
+        Dim parsed As VelratoMarbleSketchMarkup = Nothing
         ' Markup that fails to parse counts as zero shapes.
-        If Not SilaMarbleSketchMarkup.TryParse(markup, parsed) OrElse parsed Is Nothing Then Return 0
+        If Not VelratoMarbleSketchMarkup.TryParse(markup, parsed) OrElse parsed Is Nothing Then Return 0
         Return parsed.Shapes.Count
     End Function
 

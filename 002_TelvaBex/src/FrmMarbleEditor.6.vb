@@ -49,7 +49,7 @@ Partial Public Class FrmMarbleEditor
             ' HashSet.Add returns False for repeats, so a service listed more than once appears
             ' only once, from its first enabled entry.
             If seen.Add(item.ServiceItemID) Then
-                table.Rows.Add(item.ServiceItemID, item.ServiceName, SilaMarbleMath.UnitName(item.SalesUnit))
+                table.Rows.Add(item.ServiceItemID, item.ServiceName, VelratoMarbleMath.UnitName(item.SalesUnit))
             End If
         Next
         ' Services already booked on the group's lines stay visible even after
@@ -58,7 +58,7 @@ Partial Public Class FrmMarbleEditor
             For Each op In line.Draft.Operations
                 ' Operations without a chosen service (ID 0 or less) are skipped.
                 If op.ServiceItemID > 0 AndAlso seen.Add(op.ServiceItemID) Then
-                    table.Rows.Add(op.ServiceItemID, op.ServiceName, SilaMarbleMath.UnitName(op.SalesUnit))
+                    table.Rows.Add(op.ServiceItemID, op.ServiceName, VelratoMarbleMath.UnitName(op.SalesUnit))
                 End If
             Next
         Next
@@ -155,15 +155,15 @@ Partial Public Class FrmMarbleEditor
             If IsReturnDocument AndAlso NetServiceAmountPreview Is Nothing Then basisDocument = -basisDocument
         End If
         ' The sign argument is -1 on return documents and 1 otherwise.
-        Return SilaMarbleMath.CalculateWageAmounts(operation.WageKind, operation.WageRate, quantity,
+        Return VelratoMarbleMath.CalculateWageAmounts(operation.WageKind, operation.WageRate, quantity,
                                                    basisDocument, DocumentExchangeRate,
                                                    If(IsReturnDocument, -1D, 1D)).BaseAmount
     End Function
 
     Private Function WageRateCaption(operation As VelratoMarbleOperationDraft) As String
-        Dim rate = SilaMarbleMath.RateText(operation.WageKind, operation.WageRate)
+        Dim rate = VelratoMarbleMath.RateText(operation.WageKind, operation.WageRate)
         If operation.WageKind = SilaMarbleRateKind.Percent Then Return rate & " من صافي المصنعية"
-        Return rate & " " & BaseCurrencyName & " / " & SilaMarbleMath.UnitName(operation.WageUnit)
+        Return rate & " " & BaseCurrencyName & " / " & VelratoMarbleMath.UnitName(operation.WageUnit)
     End Function
 
     ''' <summary>
@@ -214,7 +214,7 @@ Partial Public Class FrmMarbleEditor
             If draft.KeepsLineQuantity AndAlso draft.LengthCm = 0D AndAlso draft.WidthCm = 0D Then
                 If draft.PieceCount <= 0 OrElse draft.PieceCount <> Decimal.Truncate(draft.PieceCount) OrElse draft.PieceCount > 1000000D Then Throw New ArgumentException("عدد القطع أو المقاسات غير صحيح.")
             ElseIf draft.MaterialLineID IsNot Nothing OrElse draft.LengthCm > 0D OrElse draft.WidthCm > 0D Then
-                SilaMarbleMath.ValidateDimensions(draft.LengthCm, draft.WidthCm, draft.PieceCount)
+                VelratoMarbleMath.ValidateDimensions(draft.LengthCm, draft.WidthCm, draft.PieceCount)
             ElseIf draft.LengthCm < 0D OrElse draft.WidthCm < 0D OrElse draft.PieceCount <= 0 OrElse draft.PieceCount <> Decimal.Truncate(draft.PieceCount) OrElse draft.PieceCount > 1000000D Then
                 Throw New ArgumentException("عدد القطع أو المقاسات غير صحيح.")
             End If
@@ -241,7 +241,7 @@ Partial Public Class FrmMarbleEditor
         ' Piece and square-metre units with no manual quantity need both length and width above
         ' zero; otherwise the quantity is 0.
         If manual Is Nothing AndAlso (unit = SilaMarbleUnit.Piece OrElse unit = SilaMarbleUnit.SquareMeter) AndAlso (draft.LengthCm <= 0D OrElse draft.WidthCm <= 0D) Then Return 0D
-        Return SilaMarbleMath.Quantity(unit, draft, edges, manual)
+        Return VelratoMarbleMath.Quantity(unit, draft, edges, manual)
     End Function
 
     Private Sub RefreshGeometry()
@@ -250,7 +250,7 @@ Partial Public Class FrmMarbleEditor
         ' The area stays 0 unless the dimensions are valid and both length and width are above
         ' zero.
         _pieceArea = If(valid AndAlso _draft.LengthCm > 0D AndAlso _draft.WidthCm > 0D,
-                               SilaMarbleMath.Area(_draft.LengthCm, _draft.WidthCm, _draft.PieceCount), 0D)
+                               VelratoMarbleMath.Area(_draft.LengthCm, _draft.WidthCm, _draft.PieceCount), 0D)
         EdgeDrawing.LengthCm = _draft.LengthCm
         EdgeDrawing.WidthCm = _draft.WidthCm
         EdgeDrawing.PieceCount = _draft.PieceCount
@@ -293,7 +293,7 @@ Partial Public Class FrmMarbleEditor
         row("ServiceItemID") = operation.ServiceItemID
         row("ServiceName") = operation.ServiceName
         row("Edges") = CInt(operation.Edges)
-        row("EdgesText") = SilaMarbleMath.EdgeText(operation.Edges)
+        row("EdgesText") = VelratoMarbleMath.EdgeText(operation.Edges)
         row("Quantity") = quantity
         ' Rows without a service get DBNull for both units, so the unit columns stay blank instead
         ' of showing the first enum value.

@@ -289,7 +289,7 @@ Partial Public Class FrmMarbleEditor
         End If
         ' A scope change only blocks confirming, with the window left open; a changed price-view
         ' grant above also cancels the dialog.
-        If _scope <> SilaWorkspaceAuthorizationService.CurrentScopeIdentity() Then
+        If _scope <> VelratoWorkspaceAuthorizationService.CurrentScopeIdentity() Then
             XtraMessageBox.Show(Me,
                 "تغيّرت الشركة أو صلاحيات الجلسة. أغلق النافذة وافتح تفاصيل الرخام من الفاتورة الحالية.",
                 "تفاصيل الرخام", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -381,7 +381,7 @@ Partial Public Class FrmMarbleEditor
         ' are not validated.
         If manualLine Then Return True
         Try
-            SilaMarbleMath.ValidateGroupDimensions(draft)
+            VelratoMarbleMath.ValidateGroupDimensions(draft)
         Catch ex As ArgumentException
             FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                                                        ex, "FrmMarbleEditor.ConfirmDraft", Me, ex.Message,
@@ -411,7 +411,7 @@ Partial Public Class FrmMarbleEditor
     Private Sub FormKeys(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If _lookupOpen Then Return
         ' Escape closes only when SilaEscClose allows it for this form.
-        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             RequestCancel()
             Return

@@ -94,7 +94,7 @@ Partial Public Class FrmMarbleSettings
 
     Private Async Sub SaveSettings()
         If _busy Then Exit Sub
-        If Not VelratoMarbleTools.AllowSettingsManagement() Then
+        If Not SilaMarbleTools.AllowSettingsManagement() Then
             XtraMessageBox.Show(Me, "عذرأ... ليـس لديك الصلاحيـات الازمـة!", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
@@ -170,12 +170,12 @@ Partial Public Class FrmMarbleSettings
             If table Is Nothing OrElse table.Rows.Count <> 1 OrElse CLng(OBJ.ToDec(table.Rows(0)("MarbleExpenseTreeID"), Nothing)) <> expenseTreeID OrElse CLng(OBJ.ToDec(table.Rows(0)("MarbleJournalSheetID"), Nothing)) <> bookID OrElse (_wasteReady AndAlso CLng(OBJ.ToDec(table.Rows(0)("MarbleWasteExpenseTreeID"), Nothing)) <> wasteTreeID) Then Throw New InvalidOperationException("تعذر تأكيد حفظ حسابات الرخام.")
             ' Runs only after the read-back matches, so the runtime settings and the catalog cache
             ' never reflect an unconfirmed save.
-            VelratoMarbleRuntime.CaptureCompanySettings(table.Rows(0), connectionString)
-            VelratoMarbleCatalogCache.Invalidate(connectionString)
+            SilaMarbleRuntime.CaptureCompanySettings(table.Rows(0), connectionString)
+            SilaMarbleCatalogCache.Invalidate(connectionString)
             Me.StatusLabel.Text = "تم تخزين حسابات مصنعيات الرخام."
             XtraMessageBox.Show(Me, "تم تخزين حسابات مصنعيات الرخام.", "إعدادات الرخام", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Catch ex As Exception
-            VelratoMarbleTools.ShowError(Me, ex)
+            SilaMarbleTools.ShowError(Me, ex)
             Me.StatusLabel.Text = "تعذر تخزين حسابات الرخام."
         Finally
             ' Also runs on the Exit Sub taken after a failed validation, so BtnSave is always
@@ -338,7 +338,7 @@ Partial Public Class FrmMarbleSettings
             End If
             Me.StatusLabel.Text = "اختر الحسابين ثم «تخزين». لا تُعتمد فاتورة رخام قبل تحديدهما."
         Catch ex As Exception
-            VelratoMarbleTools.ShowError(Me, ex)
+            SilaMarbleTools.ShowError(Me, ex)
             Me.StatusLabel.Text = "تعذر تحميل حسابات الرخام."
         Finally
             SetBusy(False)

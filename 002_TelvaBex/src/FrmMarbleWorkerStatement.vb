@@ -39,7 +39,7 @@ Public Class FrmMarbleWorkerStatement
             ' throwing.
             If RequireCurrentAuthorization IsNot Nothing Then
                 RequireCurrentAuthorization.Invoke()
-            ElseIf Not VelratoMarbleRuntime.CanViewWages() Then
+            ElseIf Not SilaMarbleRuntime.CanViewWages() Then
                 Throw New UnauthorizedAccessException("لا تملك صلاحية عرض أجور الفنيين.")
             End If
             Return True
@@ -197,7 +197,7 @@ Public Class FrmMarbleWorkerStatement
                     PeriodFrom.DateTime.Date, PeriodTo.DateTime.Date)
         Else
             Dim report As New VelratoReportFrameInfo With {
-                .Title = VelratoGridPrint.TitleFromCaption(Text),
+                .Title = SilaGridPrint.TitleFromCaption(Text),
                 .PrintedBy = Convert.ToString(UserCaption),
                 .PrintedAt = Now
             }
@@ -216,7 +216,7 @@ Public Class FrmMarbleWorkerStatement
                 report.AddTotal("إجمالي الكشف", "أجر الفني", grandTotal.ToString("n3"), Nothing)
                 report.AddTotal("إجمالي الكشف", "عدد العمليات", table.Rows.Count.ToString("n0"), Nothing)
             End If
-            VelratoGridPrint.ShowPreview(GridControlStatement, report)
+            SilaGridPrint.ShowPreview(GridControlStatement, report)
         End If
     End Sub
     Private Sub AccountClick(sender As Object, e As EventArgs) Handles BtnAccount.Click

@@ -359,7 +359,7 @@ Partial Public Class FrmMedicinePicker
 
     Private Sub SearchTyping_KeyPress(sender As Object, e As KeyPressEventArgs) _
         Handles View.KeyPress
-        VelratoSearchTyping.Redirect(View, SearchText, e)
+        SilaSearchTyping.Redirect(View, SearchText, e)
     End Sub
 #End Region
 

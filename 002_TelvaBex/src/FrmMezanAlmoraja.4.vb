@@ -89,7 +89,7 @@ Partial Public Class FrmMezanAlmoraja
                                                  End Sub
         AddHandler GridView1.RowCellStyle, Sub(sender, e)
                                                Dim Row = GridView1.GetDataRow(e.RowHandle)
-                                               If Row IsNot Nothing AndAlso SilaTrialBalancePresentation.IsMissingAccount(Row) Then e.Appearance.ForeColor = SilaWorkspaceThemeHelper.WarningColor
+                                               If Row IsNot Nothing AndAlso SilaTrialBalancePresentation.IsMissingAccount(Row) Then e.Appearance.ForeColor = VelratoWorkspaceThemeHelper.WarningColor
                                            End Sub
     End Sub
 
@@ -101,20 +101,20 @@ Partial Public Class FrmMezanAlmoraja
     End Sub
 
     Private Sub ApplySilaTheme()
-        _chart.BackColor = SilaWorkspaceThemeHelper.WindowColor
-        _chart.BorderOptions.Color = SilaWorkspaceThemeHelper.BorderColor
-        _chart.Legend.BackColor = SilaWorkspaceThemeHelper.WindowColor
-        _chart.Legend.TextColor = SilaWorkspaceThemeHelper.ControlTextColor
-        SilaWorkspaceThemeHelper.ApplySeriesColor(DebitSeries, SilaWorkspaceThemeHelper.PrimaryColor)
-        SilaWorkspaceThemeHelper.ApplySeriesColor(CreditSeries, SilaWorkspaceThemeHelper.DangerColor)
+        _chart.BackColor = VelratoWorkspaceThemeHelper.WindowColor
+        _chart.BorderOptions.Color = VelratoWorkspaceThemeHelper.BorderColor
+        _chart.Legend.BackColor = VelratoWorkspaceThemeHelper.WindowColor
+        _chart.Legend.TextColor = VelratoWorkspaceThemeHelper.ControlTextColor
+        VelratoWorkspaceThemeHelper.ApplySeriesColor(DebitSeries, VelratoWorkspaceThemeHelper.PrimaryColor)
+        VelratoWorkspaceThemeHelper.ApplySeriesColor(CreditSeries, VelratoWorkspaceThemeHelper.DangerColor)
         Dim Diagram = TryCast(_chart.Diagram, DevExpress.XtraCharts.XYDiagram)
         If Diagram IsNot Nothing Then
-            Diagram.DefaultPane.BackColor = SilaWorkspaceThemeHelper.WindowColor
-            Diagram.DefaultPane.BorderColor = SilaWorkspaceThemeHelper.BorderColor
-            Diagram.AxisX.Color = SilaWorkspaceThemeHelper.BorderColor
-            Diagram.AxisY.Color = SilaWorkspaceThemeHelper.BorderColor
-            Diagram.AxisX.Label.TextColor = SilaWorkspaceThemeHelper.ControlTextColor
-            Diagram.AxisY.Label.TextColor = SilaWorkspaceThemeHelper.ControlTextColor
+            Diagram.DefaultPane.BackColor = VelratoWorkspaceThemeHelper.WindowColor
+            Diagram.DefaultPane.BorderColor = VelratoWorkspaceThemeHelper.BorderColor
+            Diagram.AxisX.Color = VelratoWorkspaceThemeHelper.BorderColor
+            Diagram.AxisY.Color = VelratoWorkspaceThemeHelper.BorderColor
+            Diagram.AxisX.Label.TextColor = VelratoWorkspaceThemeHelper.ControlTextColor
+            Diagram.AxisY.Label.TextColor = VelratoWorkspaceThemeHelper.ControlTextColor
         End If
         ' Result colours are reapplied only for a current snapshot; before the first load, or
         ' while stale, the difference labels keep their colours.
@@ -136,9 +136,9 @@ Partial Public Class FrmMezanAlmoraja
         For Index As Integer = 0 To 2
             Dim Difference As Decimal = Totals(Calculated(Index)) - Totals(Recorded(Index))
             ' A partial output is never judged, so it always gets the neutral text colour.
-            _differences(Index).Appearance.ForeColor = If(output.IsPartial, SilaWorkspaceThemeHelper.ControlTextColor, If(Difference = 0D, SilaWorkspaceThemeHelper.SuccessColor, SilaWorkspaceThemeHelper.DangerColor))
+            _differences(Index).Appearance.ForeColor = If(output.IsPartial, VelratoWorkspaceThemeHelper.ControlTextColor, If(Difference = 0D, VelratoWorkspaceThemeHelper.SuccessColor, VelratoWorkspaceThemeHelper.DangerColor))
         Next
-        _qualityLabel.Appearance.ForeColor = If(output.MissingAccountCount > 0, SilaWorkspaceThemeHelper.WarningColor, SilaWorkspaceThemeHelper.SuccessColor)
+        _qualityLabel.Appearance.ForeColor = If(output.MissingAccountCount > 0, VelratoWorkspaceThemeHelper.WarningColor, VelratoWorkspaceThemeHelper.SuccessColor)
     End Sub
 
     Private Sub BtnClear_Click(sender As Object, e As EventArgs) Handles BtnClear.Click

@@ -27,14 +27,14 @@ Partial Public Class FrmMezanAlmoraja
         ' Keeps the designed size but shrinks it to fit the screen's working area, leaving a 24 by
         ' 32 pixel margin.
         Size = New Size(Math.Min(Width, wa.Width - 24), Math.Min(Height, wa.Height - 32))
-        _subLedgerCollapseAvailable = VelratoSubLedgerSettings.IsEnabled()
+        _subLedgerCollapseAvailable = SilaSubLedgerSettings.IsEnabled()
         ChSubLedgerCollapse.Visible = _subLedgerCollapseAvailable
-        VelratoReportDimensions.ApplyLayoutItem(ReportLayoutChSubLedgerCollapse, _subLedgerCollapseAvailable)
+        SilaReportDimensions.ApplyLayoutItem(ReportLayoutChSubLedgerCollapse, _subLedgerCollapseAvailable)
         ApplyPartyCollapseVisibility()
         ResetFilters()
-        VelratoReportDimensions.ApplyCostCenterLayoutFilter(TreeCostID, TreeCostName, ReportLayoutTreeCostName)
-        Call VelratoDimensionUi.ApplyProjectLayoutFilter(ProjectID, ProjectName, ReportLayoutProjectName)
-        VelratoDimensionUi.ApplyBranchLayoutFilter(BranchID, BranchName, ReportLayoutBranchName)
+        SilaReportDimensions.ApplyCostCenterLayoutFilter(TreeCostID, TreeCostName, ReportLayoutTreeCostName)
+        Call SilaDimensionUi.ApplyProjectLayoutFilter(ProjectID, ProjectName, ReportLayoutProjectName)
+        SilaDimensionUi.ApplyBranchLayoutFilter(BranchID, BranchName, ReportLayoutBranchName)
         _sessionKey = VelratoSessionContext.Current.CacheKey
         _loadedConnectionString = OBJ.SQLconn.ConnectionString()
         _sessionTimer.Start()
@@ -85,16 +85,16 @@ Partial Public Class FrmMezanAlmoraja
     End Function
 
     Private Function CaptureRequest() As SilaTrialBalanceRequest
-        Dim projectValue = VelratoDimensionTags.ToId(ProjectID.Text)
+        Dim projectValue = SilaDimensionTags.ToId(ProjectID.Text)
         ' Branch filtering applies only in an active branch session, and the main branch is looked
         ' up only when a branch is chosen.
-        Dim branchValue As Long = If(VelratoBranchSession.Active(), VelratoDimensionTags.ToId(BranchID.Text), 0)
+        Dim branchValue As Long = If(SilaBranchSession.Active(), SilaDimensionTags.ToId(BranchID.Text), 0)
         Return New SilaTrialBalanceRequest With {.FromDate = FromDate.DateTime.Date, .ToDate = ToDate.DateTime.Date,
             .TreeID = CLng(OBJ.ToDec(TreeID.Text, Nothing)), .ParentLevel = CInt(OBJ.ToDec(TreeParentLevel.Text, Nothing)), .TreeCostID = CLng(OBJ.ToDec(TreeCostID.Text, Nothing)),
             .TreeName = TreeName.Text, .TreeCostName = TreeCostName.Text, .PermissionScope = If(_costLocked, "مركز التكلفة محدد وفق صلاحية المستخدم", ""),
             .ProjectID = projectValue, .ProjectName = ProjectName.Text.Trim(),
             .BranchID = branchValue, .BranchName = BranchName.Text.Trim(),
-            .MainBranchID = If(branchValue > 0, VelratoBranchSession.MainBranchId(OBJ.SQLconn.ConnectionString()), 0)}
+            .MainBranchID = If(branchValue > 0, SilaBranchSession.MainBranchId(OBJ.SQLconn.ConnectionString()), 0)}
     End Function
 
     Private Sub ModeChanged(sender As Object, e As EventArgs) Handles MezanType.EditValueChanged
@@ -110,7 +110,7 @@ Partial Public Class FrmMezanAlmoraja
             _filteredLeaves = SelectFilteredLeafRows()
             Dim grouped = CurrentMode() = VelratoTrialBalanceDisplayMode.Grouped
             ' Non-grouped modes bind a copy, so the grid never binds the snapshot's own table.
-            _boundRows = If(grouped, VelratoTrialBalancePresentation.GroupRows(_filteredLeaves), _filteredLeaves.Copy())
+            _boundRows = If(grouped, SilaTrialBalancePresentation.GroupRows(_filteredLeaves), _filteredLeaves.Copy())
             ' The old grid filter and find text are cleared before rebinding. The saved leaf
             ' filter is put back at the end only where it applies.
             GridView1.ActiveFilter.Clear() : GridView1.ApplyFindFilter("")
@@ -218,14 +218,14 @@ Partial Public Class FrmMezanAlmoraja
     Private Sub UpdateAnalysis(output As SilaTrialBalanceOutput)
         DebitSeries.Points.Clear()
         CreditSeries.Points.Clear()
-        For Each row As DataRow In VelratoTrialBalancePresentation.PairTotals(output.Totals).Rows
+        For Each row As DataRow In SilaTrialBalancePresentation.PairTotals(output.Totals).Rows
             DebitSeries.Points.Add(New DevExpress.XtraCharts.SeriesPoint(CStr(row("Pair")), New Double() {Convert.ToDouble(CDec(row("Debit")))}))
             CreditSeries.Points.Add(New DevExpress.XtraCharts.SeriesPoint(CStr(row("Pair")), New Double() {Convert.ToDouble(CDec(row("Credit")))}))
         Next
         Dim rankColumns = New String() {"ma2", "da2", "movement"}
         For i = 0 To 2
             ' Top 10 accounts by ma2, by da2 and by movement, in that order of the rank grids.
-            _ranks(i).DataSource = VelratoTrialBalancePresentation.Rank(output.Rows, rankColumns(i), 10)
+            _ranks(i).DataSource = SilaTrialBalancePresentation.Rank(output.Rows, rankColumns(i), 10)
         Next
     End Sub
 
@@ -322,9 +322,9 @@ Partial Public Class FrmMezanAlmoraja
                 ' The cost center is locked when the user has no cost center access or
                 ' ChangeTreeCost is 0.
                 _costLocked = Not FormAccess("مراكز التكلفة", False) OrElse (UserDr IsNot Nothing AndAlso OBJ.ToDec(UserDr("ChangeTreeCost"), Nothing) = 0)
-                VelratoReportDimensions.ResetCostCenterFilter(TreeCostID, TreeCostName)
-                VelratoDimensionUi.ClearProject(ProjectID, ProjectName, Nothing)
-                VelratoDimensionUi.ResetReportBranch(BranchID, BranchName)
+                SilaReportDimensions.ResetCostCenterFilter(TreeCostID, TreeCostName)
+                SilaDimensionUi.ClearProject(ProjectID, ProjectName, Nothing)
+                SilaDimensionUi.ResetReportBranch(BranchID, BranchName)
             End If
             ' The default period runs from the first day of the current month through today.
             FromDate.EditValue = New Date(Date.Today.Year, Date.Today.Month, 1)

@@ -117,7 +117,7 @@ Partial Public Class FrmMezanAlmoraja
         TreeParentLevel.Text = request.ParentLevel.ToString
         TreeCostID.Text = request.TreeCostID.ToString : TreeCostName.Text = request.TreeCostName
         _costLocked = costLocked : _binding = False
-        _snapshot = New VelratoTrialBalanceSnapshot(rows, request, "Data Source=.;Initial Catalog=dbTelvaBex-demo;Integrated Security=True")
+        _snapshot = New SilaTrialBalanceSnapshot(rows, request, "Data Source=.;Initial Catalog=dbTelvaBex-demo;Integrated Security=True")
         _loadedConnectionString = "Data Source=.;Initial Catalog=dbTelvaBex-demo;Integrated Security=True"
         _stale = False
         ApplyMode()
@@ -136,7 +136,7 @@ Partial Public Class FrmMezanAlmoraja
         Dim filters = _shell.CaptureFilters()
         Dim connection = OBJ.SQLconn.ConnectionString
         Dim collapse As Boolean = _subLedgerCollapseAvailable AndAlso ChSubLedgerCollapse.Checked
-        Dim partyAxis = VelratoSubLedgerControlService.ChartMode()
+        Dim partyAxis = SilaSubLedgerControlService.ChartMode()
         ' HARDEN-2025-05-07: bind the session cache key and a new generation to
         ' this load; a newer generation discards the result below.
         Dim sessionKey = VelratoSessionContext.Current.CacheKey
@@ -155,18 +155,18 @@ Partial Public Class FrmMezanAlmoraja
             Dim source = VelratoDocumentClassificationRuntime.DisplaySource(connection)
             ' The worker lambda uses only captured values, not form controls, because it runs off
             ' the UI thread.
-            Dim rows As DataTable = Await Task.Run(Function() VelratoTrialBalanceDataService.LoadScoped(source, request.FromDate, request.ToDate,
+            Dim rows As DataTable = Await Task.Run(Function() SilaTrialBalanceDataService.LoadScoped(source, request.FromDate, request.ToDate,
                                           request.TreeID, request.ParentLevel, request.TreeCostID,
                                           request.ProjectID, request.BranchID, request.MainBranchID))
             ' Q-LEDGER-01: عند طيّ الأستاذ المساعد تتحوّل الصفوف إلى إجماليات
             ' داخل حساب المراقبة، بحسب الطرف أو بحسب الحساب. ChartMode يختار المحور.
             If collapse Then
                 If byParty Then
-                    rows = Await Task.Run(Function() VelratoSubLedgerReportService.CollapseByParty(
-                        rows, connection, VelratoSubLedgerControlService.LoadControls(connection), partyAxis))
+                    rows = Await Task.Run(Function() SilaSubLedgerReportService.CollapseByParty(
+                        rows, connection, SilaSubLedgerControlService.LoadControls(connection), partyAxis))
                 Else
-                    rows = Await Task.Run(Function() VelratoSubLedgerReportService.CollapseTrialBalance(
-                        rows, connection, VelratoSubLedgerControlService.LoadControls(connection), partyAxis))
+                    rows = Await Task.Run(Function() SilaSubLedgerReportService.CollapseTrialBalance(
+                        rows, connection, SilaSubLedgerControlService.LoadControls(connection), partyAxis))
                 End If
             End If
             ' HARDEN-2025-05-07 (Q-SCOPE): discard the result if the form was closed,
@@ -176,7 +176,7 @@ Partial Public Class FrmMezanAlmoraja
             ' If the session changed, the old snapshot is kept and _stale stays True. Drill-down
             ' stays blocked until a fresh load.
             If Not EnsureCurrentSession() Then Exit Try
-            _snapshot = New VelratoTrialBalanceSnapshot(rows, request, connection)
+            _snapshot = New SilaTrialBalanceSnapshot(rows, request, connection)
             _sessionKey = sessionKey
             _loadedConnectionString = connection
             ' _binding stays True while the search text, leaf filter and grid filter are reset,
@@ -216,7 +216,7 @@ Partial Public Class FrmMezanAlmoraja
         ' Q-LEDGER-01: a collapsed party row in the leaf grid is a
         ' subtotal, never a transaction account — point to the sub-ledger
         ' report instead of the GL-of-leaf that could not represent it.
-        If VelratoSubLedgerReportService.IsCollapsedRow(focused) Then
+        If SilaSubLedgerReportService.IsCollapsedRow(focused) Then
             XtraMessageBox.Show("هذا سطر إجمالي للحسابات التحليلية في الأستاذ المساعد. افتح «دفتر الأستاذ المساعد» لتفاصيلها، أو ألغِ «طي الأستاذ المساعد».",
                                 "ميزان المراجعة")
             Exit Sub
@@ -233,7 +233,7 @@ Partial Public Class FrmMezanAlmoraja
         _busy = True : UpdateActionState()
         Try
             Dim source = VelratoDocumentClassificationRuntime.DisplaySource(connection)
-            Dim details As DataTable = Await Task.Run(Function() VelratoTrialBalanceDataService.LoadAccountDetails(accountID, request, source))
+            Dim details As DataTable = Await Task.Run(Function() SilaTrialBalanceDataService.LoadAccountDetails(accountID, request, source))
             If IsDisposed OrElse generation <> _generation OrElse Not EnsureCurrentSession() Then Exit Try
             ' HARDEN-2025-05-07: live-GL guard. The user can post a voucher between
             ' the trial balance load and the drill-down; if the live totals no longer

@@ -66,8 +66,8 @@ Partial Public Class FrmMojmalDakhl
                 End If
             Next
 
-            Dim model As SilaInventoryReportFooterModel =
-                SilaInventoryReportFooterModel.FromIncomeRows(rows)
+            Dim model As VelratoInventoryReportFooterModel =
+                VelratoInventoryReportFooterModel.FromIncomeRows(rows)
             ' The unallocated base is repeated on every line of an invoice, so it is summed once
             ' per sheet and invoice key. For example, 3 lines each carrying 10 add 10 to the
             ' total, not 30.
@@ -83,7 +83,7 @@ Partial Public Class FrmMojmalDakhl
                         Convert.ToString(sourceRow("ProfitInvoiceID"))
                     If seenInvoices.Add(invoiceKey) Then
                         invoiceLevelUnallocated += _
-                            SilaInventoryReportFooterModel.ToDecimalSafe(
+                            VelratoInventoryReportFooterModel.ToDecimalSafe(
                                 sourceRow("ProfitUnallocatedBase"))
                     End If
                 End If
@@ -139,7 +139,7 @@ Partial Public Class FrmMojmalDakhl
             ReportLayoutGroup_Gartefen.Visibility
 
         If Not _itemPickerAttached Then
-            SilaItemPickerEditorSupport.Attach(
+            VelratoItemPickerEditorSupport.Attach(
                 ItemName, AddressOf SelectReportItem,
                 AddressOf ClearReportItemSelectionFromEditor)
             _itemPickerAttached = True
@@ -523,7 +523,7 @@ Partial Public Class FrmMojmalDakhl
         ' current state of the filter controls.
         frame.AddFilters(If(_appliedReportFilterTitle,
                             _reportFilterPresentation.Snapshot()))
-        Dim footerModel As SilaInventoryReportFooterModel = _
+        Dim footerModel As VelratoInventoryReportFooterModel = _
             _reportFooterPresenter.Model
         ' Keys are "section|metric" captions from the footer model, mapped to the grid fields
         ' whose number format they use.
@@ -559,7 +559,7 @@ Partial Public Class FrmMojmalDakhl
         ColumnPlan().PreparePrint(link)
 
         link.RightToLeftLayout = True
-        SilaReportFrame.Apply(link, BuildPrintFrame(company))
+        VelratoReportFrame.Apply(link, BuildPrintFrame(company))
         ps.ExportOptions.PrintPreview.DefaultFileName = "تقرير أرباح الفواتير"
         Return link
     End Function

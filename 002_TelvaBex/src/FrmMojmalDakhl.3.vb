@@ -120,7 +120,7 @@ Partial Public Class FrmMojmalDakhl
     Private Function ApplyReportItemSelection(selectedID As Long, barcode As String, connectionString As String, revision As Integer) As Boolean
         If selectedID <= 0 OrElse Not CanEditReportItemSelection() OrElse Not IsCurrentItemSelectionRequest(connectionString, revision) Then Return False
         Try
-            If Not VelratoItemMasterQueryHelper.MatchesItem(connectionString, selectedID, CurrentItemScope()) Then
+            If Not SilaItemMasterQueryHelper.MatchesItem(connectionString, selectedID, CurrentItemScope()) Then
                 XtraMessageBox.Show("الصنف غير متاح ضمن فلاتر الأصناف الحالية.", "اختيار الصنف", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Return False
             End If
@@ -225,7 +225,7 @@ Partial Public Class FrmMojmalDakhl
             If FatoraID = 0 Then Exit Sub
             ' When the reference-document handler opens the document, the generic invoice form is
             ' skipped.
-            If VelratoReferenceDocuments.Open(0, fatoraType, FatoraID, Me) Then Exit Sub
+            If SilaReferenceDocuments.Open(0, fatoraType, FatoraID, Me) Then Exit Sub
 
             Dim FatDrForm As New FrmFatora() With {.DocumentType_Sheet = fatoraType, .SelectedFatoraID = FatoraID, .MinimizeBox = False}
             FatDrForm.Show(Me)

@@ -24,16 +24,16 @@ Partial Public Class FrmMojmalDakhl
         End If
     End Sub
     Private Sub TreeName_Mandob_Click(sender As Object, e As EventArgs) Handles TreeName_Mandob.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If TreeName_Mandob.Properties.TextEditStyle = TextEditStyles.Standard Then Exit Sub
         TreeName_Mandob_ButtonClick(Nothing, Nothing)
     End Sub
 
     Private Sub ShippingComName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles ShippingComName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
             ' Marked before clearing so the Click handler, which checks ConsumeDeleteButtonClick
             ' first, can tell this press apart from a plain click.
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ' Clearing reuses the Delete key path, so it does nothing when the editor is in
             ' Standard style.
             ShippingComName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
@@ -61,7 +61,7 @@ Partial Public Class FrmMojmalDakhl
     End Sub
 
     Private Sub ShippingComName_Click(sender As Object, e As EventArgs) Handles ShippingComName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If ShippingComName.Properties.TextEditStyle = TextEditStyles.Standard Then Exit Sub
         ShippingComName_ButtonClick(Nothing, Nothing)
     End Sub

@@ -35,7 +35,7 @@ Partial Public Class FrmMojmalDakhl
                 ItemFilterWhere &= " AND a.TreeCostID=" & OBJ.ToDec(TreeCostID.Text)
             End If
             ItemFilterWhere &= SilaDimensionTags.ProjectCondition("a.ProjectID", ProjectID.Text)
-            ItemFilterWhere &= SilaBranchScope.ReportFilter("a.BranchID", BranchID.Text)
+            ItemFilterWhere &= VelratoBranchScope.ReportFilter("a.BranchID", BranchID.Text)
             If OBJ.ToDec(ItemID.Text) <> 0 Then
                 CostScopeWhere &= " AND c.ItemID=" & OBJ.ToDec(ItemID.Text)
             End If
@@ -86,7 +86,7 @@ Partial Public Class FrmMojmalDakhl
             If ItemAlmaqas.Text.Trim <> "" Then CostScopeWhere &= SilaInventoryReportQueryPolicy.TextEquals("c.ItemAlmaqas", ItemAlmaqas.Text, Param, "@ProfitItemAlmaqas")
             If ItemStoreName.Text.Trim <> "" Then CostScopeWhere &= SilaInventoryReportQueryPolicy.TextEquals("c.ItemStoreName", ItemStoreName.Text, Param, "@ProfitItemStoreName")
 
-            Dim profitLineAllocation As String = SilaInvoiceProfitCalculationService.BuildLineAllocationApply("a", "b", "profitLine")
+            Dim profitLineAllocation As String = VelratoInvoiceProfitCalculationService.BuildLineAllocationApply("a", "b", "profitLine")
             Dim tbl = "
 SELECT
     ISNULL(b.ItemName, c.ItemName) AS ItemName,
@@ -141,13 +141,13 @@ WHERE a.Del <> 1
             Dim presentationSnapshot As String = _reportFilterPresentation.Snapshot()
             ' Filter inputs stay locked while the queries run. The handle is disposed in Finally.
             filterDisposable = SilaReportFilterPresentation.SuspendInputs(ReportFilterLayout, ReportDrawerLayout, PanelControl1)
-            Dim dr = Await SilaReadOnlyDataLoader.ExecuteDataTableAsync(tbl, Param, 60, Threading.CancellationToken.None)
+            Dim dr = Await VelratoReadOnlyDataLoader.ExecuteDataTableAsync(tbl, Param, 60, Threading.CancellationToken.None)
             ' Checked after every await, because the form can change while the query runs.
             If localSearchVersion <> _searchVersion OrElse IsDisposed Then Exit Try
 
             Dim isRestrictedSession As Boolean = SilaDocumentClassification.IsRestrictedSession()
             If isRestrictedSession Then
-                Dim authorizedPeerDataTable = Await SilaReadOnlyDataLoader.ExecuteBusinessDataTableAsync(tbl, Param, 60, Threading.CancellationToken.None)
+                Dim authorizedPeerDataTable = Await VelratoReadOnlyDataLoader.ExecuteBusinessDataTableAsync(tbl, Param, 60, Threading.CancellationToken.None)
                 ' Using disposes the peer table even when Exit Try leaves early.
                 Using authorizedPeer = authorizedPeerDataTable
                     If localSearchVersion <> _searchVersion OrElse IsDisposed Then Exit Try
@@ -163,14 +163,14 @@ WHERE a.Del <> 1
                         Dim authorizedInvoices As New HashSet(Of String)(StringComparer.Ordinal)
                         For Each authorizedRow As DataRow In authorizedPeer.Rows
                             Dim invoiceKey As String = Convert.ToString(authorizedRow("ProfitSheetID")) & ":" & Convert.ToString(authorizedRow("ProfitInvoiceID"))
-                            If visibleInvoices.Add(invoiceKey) Then unallocatedDifference += SilaInventoryReportFooterModel.ToDecimalSafe(authorizedRow("ProfitUnallocatedBase"))
+                            If visibleInvoices.Add(invoiceKey) Then unallocatedDifference += VelratoInventoryReportFooterModel.ToDecimalSafe(authorizedRow("ProfitUnallocatedBase"))
                         Next
                         For Each visibleRow As DataRow In dr.Rows
                             ' Skip the summary row appended just above, recognised by its ItemName
                             ' text, so its figures are not subtracted a second time.
                             If Convert.ToString(visibleRow("ItemName")) = "إجمالي حركات غير معروضة بحسب الصلاحية" Then Continue For
                             Dim invoiceKey As String = Convert.ToString(visibleRow("ProfitSheetID")) & ":" & Convert.ToString(visibleRow("ProfitInvoiceID"))
-                            If authorizedInvoices.Add(invoiceKey) Then unallocatedDifference -= SilaInventoryReportFooterModel.ToDecimalSafe(visibleRow("ProfitUnallocatedBase"))
+                            If authorizedInvoices.Add(invoiceKey) Then unallocatedDifference -= VelratoInventoryReportFooterModel.ToDecimalSafe(visibleRow("ProfitUnallocatedBase"))
                         Next
                         If unallocatedDifference <> 0 Then
                             If showsProfitColumns Then
@@ -189,7 +189,7 @@ WHERE a.Del <> 1
 
             Dim loadedPeriodExpenses As Decimal = 0D
             Dim hasLoadedPeriodExpenses As Boolean = False
-            Dim currentUserNumber As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+            Dim currentUserNumber As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
             ' Period expenses are only queried when this is False, that is, when the user is not
             ' fixed to one store. A user fixed to one store gets no expense total, and the footer
             ' is flagged as unavailable.
@@ -207,7 +207,7 @@ WHERE a.Del <> 1
                     expenseFilter &= " AND a.TreeCostID=" & ProfitSecurityNumber("TreeCostID")
                 End If
                 expenseFilter &= SilaDimensionTags.ProjectCondition("a.ProjectID", ProjectID.Text)
-                expenseFilter &= SilaBranchScope.ReportFilter("a.BranchID", BranchID.Text)
+                expenseFilter &= VelratoBranchScope.ReportFilter("a.BranchID", BranchID.Text)
                 ' Below full data scope, only entries saved by this user count. A user number of 0
                 ' skips the restriction.
                 If currentUserNumber <> 0 AndAlso SilaPermissionEvaluator.EvaluateLegacyPermission("BarMojmalDakhl", False).DataScope <> SilaPermissionDataScope.All Then expenseFilter &= " AND a.SaveUser=" & currentUserNumber
@@ -217,10 +217,10 @@ WHERE a.Del <> 1
                 ' The recursive CTE collects the expense root and all its descendants, and each
                 ' entry adds ma minus da. SQL Server's default recursion limit of 100 applies to
                 ' the tree depth.
-                Dim expensesSql As String = "WITH ExpenseAccounts AS (SELECT TreeID FROM TblTree WHERE TreeID=@ExpenseRoot UNION ALL SELECT child.TreeID FROM TblTree child JOIN ExpenseAccounts parent ON child.TreeParentID=parent.TreeID) SELECT SUM(ISNULL(a.ma,0)-ISNULL(a.da,0)) FROM TblQaid a JOIN TblQaidNo b ON a.QaidID=b.QaidID WHERE a.TreeID IN (SELECT TreeID FROM ExpenseAccounts) AND ISNULL(a.DocumentWait,0)<>1 AND ISNULL(a.Del,0)<>1" & expenseFilter & SilaInvoiceProfitCalculationService.BuildPeriodExpenseExclusion("a", salesTargetsTree, transferTargetsTree)
+                Dim expensesSql As String = "WITH ExpenseAccounts AS (SELECT TreeID FROM TblTree WHERE TreeID=@ExpenseRoot UNION ALL SELECT child.TreeID FROM TblTree child JOIN ExpenseAccounts parent ON child.TreeParentID=parent.TreeID) SELECT SUM(ISNULL(a.ma,0)-ISNULL(a.da,0)) FROM TblQaid a JOIN TblQaidNo b ON a.QaidID=b.QaidID WHERE a.TreeID IN (SELECT TreeID FROM ExpenseAccounts) AND ISNULL(a.DocumentWait,0)<>1 AND ISNULL(a.Del,0)<>1" & expenseFilter & VelratoInvoiceProfitCalculationService.BuildPeriodExpenseExclusion("a", salesTargetsTree, transferTargetsTree)
                 ' A restricted session reads expenses through the same business loader as the
                 ' authorized peer, so the expense figure matches the classified view.
-                Dim expensesDataTable = Await If(isRestrictedSession, SilaReadOnlyDataLoader.ExecuteBusinessDataTableAsync(expensesSql, expenseParameters, 60, Threading.CancellationToken.None), SilaReadOnlyDataLoader.ExecuteDataTableAsync(expensesSql, expenseParameters, 60, Threading.CancellationToken.None))
+                Dim expensesDataTable = Await If(isRestrictedSession, VelratoReadOnlyDataLoader.ExecuteBusinessDataTableAsync(expensesSql, expenseParameters, 60, Threading.CancellationToken.None), VelratoReadOnlyDataLoader.ExecuteDataTableAsync(expensesSql, expenseParameters, 60, Threading.CancellationToken.None))
                 ' No rows gives 0. The SUM itself returns one row even when nothing matches.
                 loadedPeriodExpenses = If(expensesDataTable.Rows.Count = 0, 0D, OBJ.ToDec(expensesDataTable.Rows(0)(0)))
                 hasLoadedPeriodExpenses = True

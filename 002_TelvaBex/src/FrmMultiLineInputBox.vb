@@ -23,7 +23,7 @@ Public Class FrmMultiLineInputBox
     End Sub
 
     Private Sub FrmMultiLineInputBox_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
-        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             CloseFromEsc()
         End If

@@ -29,7 +29,7 @@ Partial Public Class FrmNewCompany
         CmdIns.ExecuteNonQuery()
         Conn.Close()
         _creationStep = "main-branch"
-        SilaBranchService.EnsureMainBranch(str_connection_newdatabase, TXT_NAME.Text.Trim)
+        VelratoBranchService.EnsureMainBranch(str_connection_newdatabase, TXT_NAME.Text.Trim)
         _creationStep = "tables"
 
         If Conn.State = ConnectionState.Open Then Conn.Close()
@@ -97,7 +97,7 @@ SET IDENTITY_INSERT [dbo].[TblSecurity] OFF
         CmdIns = New SqlCommand(strSql, Conn)
         CmdIns.ExecuteNonQuery()
         Conn.Close()
-        SilaNewCompanyProvisioning.GrantAdministratorAllPermissions(str_connection_newdatabase)
+        VelratoNewCompanyProvisioning.GrantAdministratorAllPermissions(str_connection_newdatabase)
         If Conn.State = ConnectionState.Open Then Conn.Close()
         If CmbTreeType.SelectedIndex = 1 Then
             Conn.Open()
@@ -123,7 +123,7 @@ SET IDENTITY_INSERT [dbo].[TblSecurity] OFF
             ChkAllowUnit = 1
         End If
         Dim ShowHideTree As Integer = If(CmbTreeType.SelectedIndex = 2, 1, 0)
-        Dim workspaceShellMode As Integer = If(SilaMainShellModeResolver.ResolveForProduct(SystemTypeName, SilaName, Nothing) = SilaMainShellMode.Workspace, 1, 0)
+        Dim workspaceShellMode As Integer = If(VelratoMainShellModeResolver.ResolveForProduct(SystemTypeName, SilaName, Nothing) = SilaMainShellMode.Workspace, 1, 0)
         Conn.Open()
         Dim strSqlSetting As Object = "INSERT [dbo].[TblProgSetting] ( [VerNumber], [ProgLogOut], [AllowLocalUpdate], [EndSession], [AdminNote], [StopAutoClose], [TreeType], [CodePrinter], [ChFatoraBarcode], [PrintAfterSave], [AllowUnit], [AllowStore], [AllowSlahiaDate], [AllowQaidMaly], [CodeLabelSize], [YearStartDate], [TreeJardType], [UseSilaWorkspace], [PaperType]) VALUES ( N'0', 0, 0, 0, NULL, 0, " & OBJ.ToDec(CmbTreeType.SelectedIndex, Nothing) & ", NULL, 0, " & 0.ToString(CultureInfo.InvariantCulture) & ", 0, 0, 0, " & ChkAllowUnit & ", 0, '" & Format(YearStartDate.EditValue, "yyyy-MM-dd") & "', " & ShowHideTree & ", " & workspaceShellMode & ", 0)"
         Dim CmdInsert As New SqlCommand(strSqlSetting, Conn)
@@ -2448,7 +2448,7 @@ SET IDENTITY_INSERT [dbo].[TblTreeStatic] OFF
         Conn.Close()
         SilaCompanyTemplate.SeedModules(str_connection_newdatabase, Txt_UserName.Text, TXT_PASS.Text)
         SeedSubLedgerControls(str_connection_newdatabase, CmbTreeType.SelectedIndex)
-        Dim statementsSchemaError As String = SilaFinancialStatementsSchemaService.EnsureSchema(str_connection_newdatabase)
+        Dim statementsSchemaError As String = VelratoFinancialStatementsSchemaService.EnsureSchema(str_connection_newdatabase)
         If statementsSchemaError.Trim <> "" Then Throw New Exception(statementsSchemaError)
 
     End Sub

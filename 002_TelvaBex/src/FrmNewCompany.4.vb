@@ -390,7 +390,7 @@ COLLATE Arabic_CI_AS;
                 Throw New Exception(itemMasterStartupDecision.UserMessage & vbCrLf & itemMasterStartupDecision.Diagnostic, itemMasterStartupDecision.FailureException)
             End If
             _creationStep = "provisioning"
-            SilaNewCompanyProvisioning.Complete(str_connection_newdatabase)
+            VelratoNewCompanyProvisioning.Complete(str_connection_newdatabase)
             ' The step is set back to schema finalisation so failures in the identity-cache or
             ' system-type steps are logged under that name.
             _creationStep = "schema finalisation"
@@ -430,7 +430,7 @@ COLLATE Arabic_CI_AS;
             ' The log lists SQL error numbers from the first SqlException in the inner-exception
             ' chain, or "None" when there is none.
             Dim sqlNumbers = SilaNewCompanyDatabaseCreation.CollectSqlNumbers(FindSqlException(ex))
-            SilaStartupCoordinator.AppendStartupLog(
+            VelratoStartupCoordinator.AppendStartupLog(
                             DateTime.UtcNow.ToString("O"),
                             "Stage=NewCompanyWizard",
                             "Step=" & _creationStep,
@@ -442,7 +442,7 @@ COLLATE Arabic_CI_AS;
                 Try
                     SilaCompanyTemplate.RemoveFailedCreation(databaseConnectionStringForCleanup, databaseCreated)
                 Catch cleanupError As Exception
-                    SilaFailureDiagnostics.Capture(cleanupError, "FrmNewCompany.Cleanup", "", Nothing)
+                    VelratoFailureDiagnostics.Capture(cleanupError, "FrmNewCompany.Cleanup", "", Nothing)
                 End Try
             End If
             ShowNewCompanyFailure(ex, registrationStarted)

@@ -87,51 +87,51 @@ Partial Public Class FrmNewCompany
         '
         'HeaderLabel
         '
-        VelratoStoreChrome.ConfigureHeader(Me.HeaderLabel, "HeaderLabel", "الشركات | إنشاء شركة جديدة")
+        SilaStoreChrome.ConfigureHeader(Me.HeaderLabel, "HeaderLabel", "الشركات | إنشاء شركة جديدة")
         '
         'DescriptionLabel
         '
-        VelratoStoreChrome.ConfigureDescription(Me.DescriptionLabel, "DescriptionLabel", "خطوتان: بيانات الشركة، ثم مدير النظام. لا يُنشأ شيء قبل «إنشاء الشركة».")
+        SilaStoreChrome.ConfigureDescription(Me.DescriptionLabel, "DescriptionLabel", "خطوتان: بيانات الشركة، ثم مدير النظام. لا يُنشأ شيء قبل «إنشاء الشركة».")
         '
         'Body
         '
-        VelratoStoreChrome.ConfigureBody(Me.Body, "Body")
+        SilaStoreChrome.ConfigureBody(Me.Body, "Body")
         '
         'Steps
         '
         Me.Steps.Name = "Steps"
         Me.Steps.Dock = System.Windows.Forms.DockStyle.Fill
-        VelratoStoreChrome.ConfigurePage(Me.CompanyPage, "CompanyPage", "1. بيانات الشركة", "TabCompanySvg", resources)
-        VelratoStoreChrome.ConfigurePage(Me.AdminPage, "AdminPage", "2. مدير النظام", "TabAdminSvg", resources)
+        SilaStoreChrome.ConfigurePage(Me.CompanyPage, "CompanyPage", "1. بيانات الشركة", "TabCompanySvg", resources)
+        SilaStoreChrome.ConfigurePage(Me.AdminPage, "AdminPage", "2. مدير النظام", "TabAdminSvg", resources)
         Me.Steps.TabPages.AddRange(New DevExpress.XtraTab.XtraTabPage() {Me.CompanyPage, Me.AdminPage})
         Me.Steps.SelectedTabPage = Me.CompanyPage
         '
         'CompanyGroup
         '
         Dim companyRows As Integer() = New Integer() {34, 34, 34, 52}
-        VelratoStoreChrome.ConfigureGroup(Me.CompanyGroup, "CompanyGroup", "بيانات الشركة الجديدة", companyRows)
+        SilaStoreChrome.ConfigureGroup(Me.CompanyGroup, "CompanyGroup", "بيانات الشركة الجديدة", companyRows)
         '
         'CompanyGrid
         '
-        VelratoStoreChrome.ConfigurePairs(Me.CompanyGrid, "CompanyGrid", 2, 130, companyRows)
+        SilaStoreChrome.ConfigurePairs(Me.CompanyGrid, "CompanyGrid", 2, 130, companyRows)
         '
         'TXT_NAME
         '
-        VelratoStoreChrome.ConfigureText(Me.TXT_NAME, "TXT_NAME", "", False, False)
+        SilaStoreChrome.ConfigureText(Me.TXT_NAME, "TXT_NAME", "", False, False)
         Me.TXT_NAME.TabIndex = 0
         Me.TXT_NAME.EnterMoveNextControl = True
         Me.TXT_NAME.Properties.NullValuePrompt = "اسم الشركة كما سيظهر في القائمة"
         Me.TXT_NAME.Properties.NullValuePromptShowForEmptyValue = True
-        VelratoStoreChrome.PlaceField(Me.CompanyGrid, "اسم الشركة :", Me.TXT_NAME, 0, 0, 1)
+        SilaStoreChrome.PlaceField(Me.CompanyGrid, "اسم الشركة :", Me.TXT_NAME, 0, 0, 1)
         Me.LabelCompanyName = LabelAt(Me.CompanyGrid, 0, 0, "LabelCompanyName")
         '
         'TXT_DATABASE
         '
-        VelratoStoreChrome.ConfigureText(Me.TXT_DATABASE, "TXT_DATABASE", "", True, False)
+        SilaStoreChrome.ConfigureText(Me.TXT_DATABASE, "TXT_DATABASE", "", True, False)
         Me.TXT_DATABASE.TabIndex = 1
         Me.TXT_DATABASE.EnterMoveNextControl = True
         Me.TXT_DATABASE.ToolTip = "اسم تقني لقاعدة بيانات الشركة على الخادم، ولا يتكرر."
-        VelratoStoreChrome.PlaceField(Me.CompanyGrid, "اسم قاعدة البيانات :", Me.TXT_DATABASE, 1, 0, 1)
+        SilaStoreChrome.PlaceField(Me.CompanyGrid, "اسم قاعدة البيانات :", Me.TXT_DATABASE, 1, 0, 1)
         Me.LabelDatabaseName = LabelAt(Me.CompanyGrid, 1, 0, "LabelDatabaseName")
         '
         'SystemType
@@ -145,7 +145,7 @@ Partial Public Class FrmNewCompany
         Me.SystemType.EnterMoveNextControl = True
         Me.SystemType.Tag = "index"
         Me.SystemType.ToolTip = "نوع نشاط الشركة الجديدة"
-        VelratoStoreChrome.PlaceField(Me.CompanyGrid, "نوع النشاط :", Me.SystemType, 0, 1, 1)
+        SilaStoreChrome.PlaceField(Me.CompanyGrid, "نوع النشاط :", Me.SystemType, 0, 1, 1)
         Me.LabelActivityType = LabelAt(Me.CompanyGrid, 0, 1, "LabelActivityType")
         '
         'YearStartDate
@@ -157,7 +157,7 @@ Partial Public Class FrmNewCompany
         Me.YearStartDate.TabIndex = 3
         Me.YearStartDate.EnterMoveNextControl = True
         Me.YearStartDate.ToolTip = "تاريخ أول يوم في السنة المالية (انقر مرتين لإعادته إلى 1 يناير من السنة الحالية)"
-        VelratoStoreChrome.PlaceField(Me.CompanyGrid, "بداية العام المالي :", Me.YearStartDate, 1, 1, 1)
+        SilaStoreChrome.PlaceField(Me.CompanyGrid, "بداية العام المالي :", Me.YearStartDate, 1, 1, 1)
         Me.LabelFiscalStart = LabelAt(Me.CompanyGrid, 1, 1, "LabelFiscalStart")
         '
         'CmbTreeType
@@ -168,56 +168,56 @@ Partial Public Class FrmNewCompany
         Me.CmbTreeType.Properties.Items.AddRange(New Object() {"بــــدون دليل حسابات", "دلـيل تجاري مصغر", "دلـيل حسابــات محاسبي"})
         Me.CmbTreeType.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
         Me.CmbTreeType.TabIndex = 4
-        VelratoStoreChrome.PlaceField(Me.CompanyGrid, "نوع دليل الحسابات :", Me.CmbTreeType, 0, 2, 1)
+        SilaStoreChrome.PlaceField(Me.CompanyGrid, "نوع دليل الحسابات :", Me.CmbTreeType, 0, 2, 1)
         Me.LabelChartType = LabelAt(Me.CompanyGrid, 0, 2, "LabelChartType")
         '
         'CompanyNote
         '
-        VelratoStoreChrome.ConfigureNote(Me.CompanyNote, "CompanyNote", "اسم قاعدة البيانات اسم تقني للقاعدة على الخادم، يُفضّل أن يكون بأحرف إنجليزية وبلا مسافات، ولا يتكرر؛ أما اسم الشركة فهو الذي يعرفه المستخدمون. نوع دليل الحسابات ثابت: دليل حسابات محاسبي كامل.")
-        VelratoStoreChrome.PlaceWide(Me.CompanyGrid, Me.CompanyNote, 3)
+        SilaStoreChrome.ConfigureNote(Me.CompanyNote, "CompanyNote", "اسم قاعدة البيانات اسم تقني للقاعدة على الخادم، يُفضّل أن يكون بأحرف إنجليزية وبلا مسافات، ولا يتكرر؛ أما اسم الشركة فهو الذي يعرفه المستخدمون. نوع دليل الحسابات ثابت: دليل حسابات محاسبي كامل.")
+        SilaStoreChrome.PlaceWide(Me.CompanyGrid, Me.CompanyNote, 3)
         Me.CompanyGroup.Controls.Add(Me.CompanyGrid)
         Me.CompanyPage.Controls.Add(Me.CompanyGroup)
         '
         'AdminGroup
         '
         Dim adminRows As Integer() = New Integer() {34, 34, 34, 52}
-        VelratoStoreChrome.ConfigureGroup(Me.AdminGroup, "AdminGroup", "مدير النظام: أول مستخدم يدخل به", adminRows)
+        SilaStoreChrome.ConfigureGroup(Me.AdminGroup, "AdminGroup", "مدير النظام: أول مستخدم يدخل به", adminRows)
         '
         'AdminGrid
         '
-        VelratoStoreChrome.ConfigurePairs(Me.AdminGrid, "AdminGrid", 2, 130, adminRows)
+        SilaStoreChrome.ConfigurePairs(Me.AdminGrid, "AdminGrid", 2, 130, adminRows)
         '
         'Txt_UserName
         '
-        VelratoStoreChrome.ConfigureText(Me.Txt_UserName, "Txt_UserName", "", False, False)
+        SilaStoreChrome.ConfigureText(Me.Txt_UserName, "Txt_UserName", "", False, False)
         Me.Txt_UserName.TabIndex = 0
         Me.Txt_UserName.EnterMoveNextControl = True
-        VelratoStoreChrome.PlaceField(Me.AdminGrid, "اسم المستخدم :", Me.Txt_UserName, 0, 0, 1)
+        SilaStoreChrome.PlaceField(Me.AdminGrid, "اسم المستخدم :", Me.Txt_UserName, 0, 0, 1)
         Me.LabelUserName = LabelAt(Me.AdminGrid, 0, 0, "LabelUserName")
         '
         'TXT_PASS
         '
-        VelratoStoreChrome.ConfigureText(Me.TXT_PASS, "TXT_PASS", "", False, False)
+        SilaStoreChrome.ConfigureText(Me.TXT_PASS, "TXT_PASS", "", False, False)
         Me.TXT_PASS.Properties.UseSystemPasswordChar = True
         Me.TXT_PASS.TabIndex = 1
         Me.TXT_PASS.EnterMoveNextControl = True
-        VelratoStoreChrome.PlaceField(Me.AdminGrid, "كلمة المرور :", Me.TXT_PASS, 0, 1, 1)
+        SilaStoreChrome.PlaceField(Me.AdminGrid, "كلمة المرور :", Me.TXT_PASS, 0, 1, 1)
         Me.LabelPassword = LabelAt(Me.AdminGrid, 0, 1, "LabelPassword")
         '
         'TxtPassConfirm
         '
-        VelratoStoreChrome.ConfigureText(Me.TxtPassConfirm, "TxtPassConfirm", "", False, False)
+        SilaStoreChrome.ConfigureText(Me.TxtPassConfirm, "TxtPassConfirm", "", False, False)
         Me.TxtPassConfirm.Properties.UseSystemPasswordChar = True
         Me.TxtPassConfirm.TabIndex = 2
         Me.TxtPassConfirm.EnterMoveNextControl = True
         Me.TxtPassConfirm.ToolTip = "أعد كتابة كلمة المرور نفسها للتأكد منها؛ لا تُحفظ في أي مكان."
-        VelratoStoreChrome.PlaceField(Me.AdminGrid, "تأكيد كلمة المرور :", Me.TxtPassConfirm, 1, 1, 1)
+        SilaStoreChrome.PlaceField(Me.AdminGrid, "تأكيد كلمة المرور :", Me.TxtPassConfirm, 1, 1, 1)
         Me.LabelPasswordConfirm = LabelAt(Me.AdminGrid, 1, 1, "LabelPasswordConfirm")
         '
         'ShowPasswordButton
         '
-        ShowPasswordImage = VelratoStoreChrome.LoadSvg(resources, "ShowPasswordSvg")
-        HidePasswordImage = VelratoStoreChrome.LoadSvg(resources, "HidePasswordSvg")
+        ShowPasswordImage = SilaStoreChrome.LoadSvg(resources, "ShowPasswordSvg")
+        HidePasswordImage = SilaStoreChrome.LoadSvg(resources, "HidePasswordSvg")
         Me.ShowPasswordButton.Name = "ShowPasswordButton"
         Me.ShowPasswordButton.AccessibleName = "إظهار كلمة المرور"
         Me.ShowPasswordButton.Text = "إظهار كلمة المرور"
@@ -233,37 +233,37 @@ Partial Public Class FrmNewCompany
         '
         'AdminNote
         '
-        VelratoStoreChrome.ConfigureNote(Me.AdminNote, "AdminNote", "هذا المستخدم من مجموعة «الإدارة» بكل الصلاحيات، وتدخل به أول مرة إلى الشركة. تأكد من كلمة المرور بكتابتها مرتين؛ ويمكن تغييرها بعد الدخول.")
-        VelratoStoreChrome.PlaceWide(Me.AdminGrid, Me.AdminNote, 3)
+        SilaStoreChrome.ConfigureNote(Me.AdminNote, "AdminNote", "هذا المستخدم من مجموعة «الإدارة» بكل الصلاحيات، وتدخل به أول مرة إلى الشركة. تأكد من كلمة المرور بكتابتها مرتين؛ ويمكن تغييرها بعد الدخول.")
+        SilaStoreChrome.PlaceWide(Me.AdminGrid, Me.AdminNote, 3)
         Me.AdminGroup.Controls.Add(Me.AdminGrid)
         Me.AdminPage.Controls.Add(Me.AdminGroup)
         Me.Body.Controls.Add(Me.Steps)
         '
         'StatusLabel
         '
-        VelratoStoreChrome.ConfigureStatus(Me.StatusLabel, "StatusLabel", "")
+        SilaStoreChrome.ConfigureStatus(Me.StatusLabel, "StatusLabel", "")
         '
         'NextButton
         '
-        VelratoStoreChrome.ConfigureCommand(Me.NextButton, "NextButton", "التالي", "الانتقال إلى خطوة مدير النظام", "NextSvg", resources, 130)
+        SilaStoreChrome.ConfigureCommand(Me.NextButton, "NextButton", "التالي", "الانتقال إلى خطوة مدير النظام", "NextSvg", resources, 130)
         '
         'FinishButton
         '
-        VelratoStoreChrome.ConfigureCommand(Me.FinishButton, "FinishButton", "إنشاء الشركة", "إنشاء قاعدة الشركة الجديدة وتسجيلها في قائمة الشركات", "FinishSvg", resources, 130)
+        SilaStoreChrome.ConfigureCommand(Me.FinishButton, "FinishButton", "إنشاء الشركة", "إنشاء قاعدة الشركة الجديدة وتسجيلها في قائمة الشركات", "FinishSvg", resources, 130)
         '
         'BackButton
         '
-        VelratoStoreChrome.ConfigureCommand(Me.BackButton, "BackButton", "رجوع", "العودة إلى خطوة بيانات الشركة", "BackSvg", resources, 130)
+        SilaStoreChrome.ConfigureCommand(Me.BackButton, "BackButton", "رجوع", "العودة إلى خطوة بيانات الشركة", "BackSvg", resources, 130)
         Me.BackButton.Visible = False
         Me.FinishButton.Visible = False
         '
         'Commands
         '
-        VelratoStoreChrome.ConfigureRail(Me.Commands, "Commands", New System.Windows.Forms.Control() {Me.NextButton, Me.FinishButton}, New System.Windows.Forms.Control() {Me.BackButton})
+        SilaStoreChrome.ConfigureRail(Me.Commands, "Commands", New System.Windows.Forms.Control() {Me.NextButton, Me.FinishButton}, New System.Windows.Forms.Control() {Me.BackButton})
         '
         'FrmNewCompany
         '
-        VelratoStoreChrome.ApplyFormIdentity(Me, "FrmNewCompany", "إنشاء شركة جديدة", New System.Drawing.Size(760, 520), New System.Drawing.Size(700, 480))
+        SilaStoreChrome.ApplyFormIdentity(Me, "FrmNewCompany", "إنشاء شركة جديدة", New System.Drawing.Size(760, 520), New System.Drawing.Size(700, 480))
         Me.Controls.Add(Me.Body)
         Me.Controls.Add(Me.StatusLabel)
         Me.Controls.Add(Me.Commands)

@@ -142,7 +142,7 @@ Public Class FrmNisba
 
     Private Sub BtnPrint_Click(sender As Object, e As EventArgs) Handles BtnPrint.Click
         Dim frameInfo As New VelratoReportFrameInfo With {
-            .Title = VelratoGridPrint.TitleFromCaption(Me.Text),
+            .Title = SilaGridPrint.TitleFromCaption(Me.Text),
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now
         }
@@ -152,7 +152,7 @@ Public Class FrmNisba
         If OBJ.ToDec(EiadaNo.Text, Nothing) <> 0 AndAlso EiadaName.Text.Trim.Length > 0 Then frameInfo.FilterLines.Add("القسم: " & EiadaName.Text.Trim)
         If OBJ.ToDec(DocNo.Text, Nothing) <> 0 AndAlso DocName.Text.Trim.Length > 0 Then frameInfo.FilterLines.Add("الطبيب: " & DocName.Text.Trim)
 
-        VelratoGridPrint.ShowPreview(GridView1.GridControl, frameInfo)
+        SilaGridPrint.ShowPreview(GridView1.GridControl, frameInfo)
         ' Printing is logged with record number 0 because it is not tied to one row.
         SetUserHistory(0, 0, "طباعة تقرير", "طباعة [ " & Me.Text & " ]  عند الساعة: " & Now & " ")
     End Sub

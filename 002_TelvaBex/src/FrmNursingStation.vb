@@ -165,7 +165,7 @@ Partial Public Class FrmNursingStation
             'The hospital's own answer to "how late is late", read once per session.
             overdueMinutes = Math.Max(5, HospitalInpatientSettings.MedicationOverdueMinutes())
 
-            preferenceKey = VelratoLabRequestViewPreferences.CreateKey(Cs(), MedicalClinicalSql.UserNo())
+            preferenceKey = SilaLabRequestViewPreferences.CreateKey(Cs(), MedicalClinicalSql.UserNo())
             SoundToggle.Checked = VelratoNursingStationPreferences.ReadSound(preferenceKey)
             ' An InitialEiadaNo of 0 or more overrides the saved department, and 0 opens all
             ' departments. BindDepartments later turns a value it cannot find into 0.
@@ -864,7 +864,7 @@ Partial Public Class FrmNursingStation
             Dim printLink As New DevExpress.XtraPrinting.PrintableComponentLink(ps)
             ps.Links.Add(printLink)
             printLink.Component = chartGrid
-            VelratoGridPrint.PrepareRightToLeft(printLink)
+            SilaGridPrint.PrepareRightToLeft(printLink)
             printLink.RightToLeftLayout = True
             Dim reportInfo As New VelratoReportFrameInfo With {
                 .Title = "جدول العلاج",
@@ -910,7 +910,7 @@ Partial Public Class FrmNursingStation
             Dim printLink As New DevExpress.XtraPrinting.PrintableComponentLink(ps)
             ps.Links.Add(printLink)
             printLink.Component = DosesGrid
-            VelratoGridPrint.PrepareRightToLeft(printLink)
+            SilaGridPrint.PrepareRightToLeft(printLink)
             printLink.RightToLeftLayout = True
             Dim frameInfo As New VelratoReportFrameInfo With {
                     .Title = "جدول العلاج",

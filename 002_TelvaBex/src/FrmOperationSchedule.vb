@@ -112,19 +112,19 @@ Partial Public Class FrmOperationSchedule
     ''' take the same pastel as fill and the raw theme colour as border.</summary>
     Private Sub ApplyStatusColors()
         Dim status() As Color = {
-            SilaWorkspaceThemeHelper.PrimaryColor,
-            SilaWorkspaceThemeHelper.WarningColor,
-            SilaWorkspaceThemeHelper.SuccessColor,
-            SilaWorkspaceThemeHelper.DisabledTextColor}
+            VelratoWorkspaceThemeHelper.PrimaryColor,
+            VelratoWorkspaceThemeHelper.WarningColor,
+            VelratoWorkspaceThemeHelper.SuccessColor,
+            VelratoWorkspaceThemeHelper.DisabledTextColor}
         Dim swatches() As LabelControl = {LegendPlannedSwatch, LegendProgressSwatch, LegendDoneSwatch, LegendCancelledSwatch}
         ' Dark themes take more of the status colour so the pastel still stands out. For example,
         ' 0.45 instead of 0.3 of the theme colour.
-        Dim pastelAmount As Single = If(SilaWorkspaceThemeHelper.IsDarkTheme, 0.45F, 0.3F)
+        Dim pastelAmount As Single = If(VelratoWorkspaceThemeHelper.IsDarkTheme, 0.45F, 0.3F)
         For index As Integer = 0 To status.Length - 1
             ' Label ids 1 to 4 follow the palette order, so index 0 (PLANNED) is label 1. This
             ' must stay in step with StatusLabelId and the labels created in the designer.
             Dim label As AppointmentLabel = SchedulerStorage1.Appointments.Labels.GetById(index + 1)
-            Dim pastel As Color = SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor, status(index), pastelAmount)
+            Dim pastel As Color = VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, status(index), pastelAmount)
             ' A missing label is skipped, but its legend swatch is still coloured.
             If label IsNot Nothing Then label.Color = pastel
             swatches(index).Appearance.BackColor = pastel
@@ -216,7 +216,7 @@ Partial Public Class FrmOperationSchedule
                 SchedulerStorage1.Appointments.Clear() : SchedulerStorage1.Resources.Clear()
                 SchedulerControl1.Visible = False : EmptyState.Visible = True : EditButton.Enabled = False
             End If
-            Guidance.Text = SilaFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
+            Guidance.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmOperationSchedule.RefreshSchedule", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
@@ -235,8 +235,8 @@ Partial Public Class FrmOperationSchedule
         ' Blocks DateChanged and VisibleIntervalMoved while the view and its Start are rebuilt.
         ' Otherwise they would trigger a second load in the middle of the bind.
         binding = True
-        Dim resourceColor As Color = SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor, SilaWorkspaceThemeHelper.PrimaryColor,
-            If(SilaWorkspaceThemeHelper.IsDarkTheme, 0.22F, 0.1F))
+        Dim resourceColor As Color = VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, VelratoWorkspaceThemeHelper.PrimaryColor,
+            If(VelratoWorkspaceThemeHelper.IsDarkTheme, 0.22F, 0.1F))
         SchedulerControl1.BeginUpdate()
         Try
             SchedulerStorage1.Resources.Clear()

@@ -126,10 +126,10 @@ Public Class FrmOrderPricing
 #Region "Loading"
     Private Sub FrmOrderPricing_Load(ByVal sender As Object, ByVal e As EventArgs) _
         Handles Me.Load
-        Dim permission As String = VelratoOrderWorkflowHost.PermissionKey(17, "price")
+        Dim permission As String = SilaOrderWorkflowHost.PermissionKey(17, "price")
         ' An empty permission key counts as denied, as does a key the user cannot execute.
         _permissionDenied = (permission = String.Empty) OrElse _
-                            Not VelratoOrderWorkflowHost.CanExecute(permission)
+                            Not SilaOrderWorkflowHost.CanExecute(permission)
         If _permissionDenied Then
             StatusLabel.Text = "عذرًا... ليست لديك صلاحية «تسعير أمر البيع»." & _
                                " يمنحها المدير من شاشة «الصلاحيات» ضمن «أمر البيع»."
@@ -159,7 +159,7 @@ Public Class FrmOrderPricing
                                    connection.Open()
                                    ' _sheetId is matched against DocumentType, and deleted orders
                                    ' (Del = 1) are excluded.
-                                   Dim header As DataTable = VelratoOrderWorkflowSql.Query(connection, Nothing, _
+                                   Dim header As DataTable = SilaOrderWorkflowSql.Query(connection, Nothing, _
                                        "SELECT TOP(1) ISNULL(CONVERT(nvarchar(50),f.DocumentNo),N'') AS DocumentNo," & _
                                        "ISNULL(tr.TreeName,N'') AS PartyName " & _
                                        "FROM dbo.TblFatora f LEFT JOIN dbo.TblTree tr ON tr.TreeID=f.TreeID " & _
@@ -181,9 +181,9 @@ Public Class FrmOrderPricing
                                    End If
 
                                    Dim workOrderId As Long = _
-                                       VelratoOrderWorkOrderService.FindForOrder(connection, Nothing, _sheetId, _fatoraId)
+                                       SilaOrderWorkOrderService.FindForOrder(connection, Nothing, _sheetId, _fatoraId)
                                    If workOrderId > 0 Then
-                                       workOrder = Convert.ToString(VelratoOrderWorkflowSql.Scalar(connection, Nothing, _
+                                       workOrder = Convert.ToString(SilaOrderWorkflowSql.Scalar(connection, Nothing, _
                                            "SELECT ISNULL(GarmetraAmalName,N'') FROM dbo.TblGarmetraAmal WHERE GarmetraAmalID=@id", _
                                            "@id", workOrderId), System.Globalization.CultureInfo.InvariantCulture).Trim()
                                    End If
@@ -202,12 +202,12 @@ Public Class FrmOrderPricing
                                    If unitIds = String.Empty Then
                                        Return
                                    End If
-                                   Dim units As DataTable = VelratoOrderWorkflowSql.Query(connection, Nothing, _
+                                   Dim units As DataTable = SilaOrderWorkflowSql.Query(connection, Nothing, _
                                        "SELECT UnitID,ISNULL(UnitName,N'') AS UnitName FROM dbo.TblUnity " & _
                                        "WHERE UnitID IN (" & unitIds & ")")
                                    For Each row As DataRow In units.Rows
                                        ' If a unit id appears twice, the later row's name wins.
-                                       unitNames(VelratoOrderWorkflowSql.ToLong(row("UnitID"))) = _
+                                       unitNames(SilaOrderWorkflowSql.ToLong(row("UnitID"))) = _
                                            Convert.ToString(row("UnitName"), _
                                            System.Globalization.CultureInfo.InvariantCulture).Trim()
                                    Next
@@ -273,8 +273,8 @@ Public Class FrmOrderPricing
                 ' 7.035, displayed as 7.04. It is for display only; the save sends just the
                 ' prices.
                 row("Total") = Decimal.Round( _
-                    VelratoOrderWorkflowSql.ToDec(row("Price")) * _
-                    VelratoOrderWorkflowSql.ToDec(row("DeliveredQty")), 3)
+                    SilaOrderWorkflowSql.ToDec(row("Price")) * _
+                    SilaOrderWorkflowSql.ToDec(row("DeliveredQty")), 3)
             End If
         End If
     End Sub
@@ -324,7 +324,7 @@ Public Class FrmOrderPricing
             ' (e.g. 0.0000004) is rejected. The first row that fails stops the save before
             ' anything is written.
             Dim price As Decimal = Decimal.Round( _
-                VelratoOrderWorkflowSql.ToDec(row("Price")), 6)
+                SilaOrderWorkflowSql.ToDec(row("Price")), 6)
             If price <= 0D Then
                 XtraMessageBox.Show(Me, "أدخل سعرًا أكبر من صفر للصنف «" & _
                     Convert.ToString(row("ItemName"), _
@@ -333,7 +333,7 @@ Public Class FrmOrderPricing
                 Return
             End If
             ' Prices are keyed by LineID; a repeated LineID would keep the last price.
-            prices(VelratoOrderWorkflowSql.ToLong(row("LineID"))) = price
+            prices(SilaOrderWorkflowSql.ToLong(row("LineID"))) = price
         Next
 
         Dim connectionString As String = OBJ.SQLconn.ConnectionString

@@ -154,7 +154,7 @@ Partial Public Class FrmOrderProduce
             Await Task.Run(Sub()
                                Using connection As New SqlConnection(connectionString)
                                    connection.Open()
-                                   Dim header = VelratoOrderWorkflowSql.Query(
+                                   Dim header = SilaOrderWorkflowSql.Query(
                                        connection,
                                        Nothing,
                                        "SELECT TOP(1) ISNULL(CONVERT(nvarchar(50),f.DocumentNo),N'') AS DocumentNo,ISNULL(tr.TreeName,N'') AS PartyName,ISNULL(f.StoreID,0) AS StoreID FROM dbo.TblFatora f LEFT JOIN dbo.TblTree tr ON tr.TreeID=f.TreeID WHERE f.DocumentType=@d AND f.FatoraID=@f AND ISNULL(f.Del,0)<>1",
@@ -170,14 +170,14 @@ Partial Public Class FrmOrderProduce
                                    If documentNo = String.Empty Then
                                        documentNo = _fatoraId.ToString(CultureInfo.InvariantCulture)
                                    End If
-                                   Dim workOrderId = VelratoOrderWorkOrderService.FindForOrder(connection, Nothing, _sheetId, _fatoraId)
+                                   Dim workOrderId = SilaOrderWorkOrderService.FindForOrder(connection, Nothing, _sheetId, _fatoraId)
                                    ' A work order id of 0 or less means none exists yet. The
                                    ' caption then says one is created with the first receipt.
                                    If workOrderId > 0 Then
-                                       workOrderDisplay = Convert.ToString(VelratoOrderWorkflowSql.Scalar(connection, Nothing, "SELECT ISNULL(GarmetraAmalName,N'') FROM dbo.TblGarmetraAmal WHERE GarmetraAmalID=@id", "@id", workOrderId), CultureInfo.InvariantCulture).Trim()
+                                       workOrderDisplay = Convert.ToString(SilaOrderWorkflowSql.Scalar(connection, Nothing, "SELECT ISNULL(GarmetraAmalName,N'') FROM dbo.TblGarmetraAmal WHERE GarmetraAmalID=@id", "@id", workOrderId), CultureInfo.InvariantCulture).Trim()
                                    End If
                                    _lines.Clear()
-                                   For Each line In VelratoOrderFulfilmentService.LineProgress(connection, Nothing, _sheetId, _fatoraId)
+                                   For Each line In SilaOrderFulfilmentService.LineProgress(connection, Nothing, _sheetId, _fatoraId)
                                        ' Only lines with ItemType 3 and something left to produce
                                        ' are kept. All later steps work only on these lines.
                                        If line.ItemType = 3 AndAlso line.RemainingToProduce > 0D Then _lines.Add(line)
@@ -187,18 +187,18 @@ Partial Public Class FrmOrderProduce
                                    ' ()" is not valid SQL.
                                    Dim unitIds As String = String.Join(",", _lines.Select(Function(line) line.UnitID.ToString(CultureInfo.InvariantCulture)).Distinct().ToArray())
                                    If unitIds <> String.Empty Then
-                                       For Each unit As DataRow In VelratoOrderWorkflowSql.Query(connection, Nothing, "SELECT UnitID,ISNULL(UnitName,N'') AS UnitName FROM dbo.TblUnity WHERE UnitID IN (" & unitIds & ")").Rows
-                                           unitNameById(VelratoOrderWorkflowSql.ToLong(unit("UnitID"))) = Convert.ToString(unit("UnitName"), CultureInfo.InvariantCulture).Trim()
+                                       For Each unit As DataRow In SilaOrderWorkflowSql.Query(connection, Nothing, "SELECT UnitID,ISNULL(UnitName,N'') AS UnitName FROM dbo.TblUnity WHERE UnitID IN (" & unitIds & ")").Rows
+                                           unitNameById(SilaOrderWorkflowSql.ToLong(unit("UnitID"))) = Convert.ToString(unit("UnitName"), CultureInfo.InvariantCulture).Trim()
                                        Next
                                    End If
                                    Dim settings = VelratoOrderWorkflowSettings.Read(connection, Nothing)
                                    ' The store comes from the configured production book first. If
                                    ' that yields 0 or less, the order's own store is used. A value
                                    ' of 0 means no store is shown.
-                                   Me._storeId = VelratoOrderWorkOrderService.ProductionStoreOf(connection, Nothing, settings.ProductionSheet)
-                                   If _storeId <= 0 Then _storeId = VelratoOrderWorkflowSql.ToLong(header.Rows(0)("StoreID"))
+                                   Me._storeId = SilaOrderWorkOrderService.ProductionStoreOf(connection, Nothing, settings.ProductionSheet)
+                                   If _storeId <= 0 Then _storeId = SilaOrderWorkflowSql.ToLong(header.Rows(0)("StoreID"))
                                    If _storeId > 0 Then
-                                       storeDisplay = Convert.ToString(VelratoOrderWorkflowSql.Scalar(connection, Nothing, "SELECT ISNULL(StoreName,N'') FROM dbo.TblStore WHERE StoreID=@s", "@s", _storeId), CultureInfo.InvariantCulture).Trim()
+                                       storeDisplay = Convert.ToString(SilaOrderWorkflowSql.Scalar(connection, Nothing, "SELECT ISNULL(StoreName,N'') FROM dbo.TblStore WHERE StoreID=@s", "@s", _storeId), CultureInfo.InvariantCulture).Trim()
                                    End If
                                    Dim books As List(Of VelratoOrderTargetBook) = VelratoOrderDocumentFactory.TargetBooks(connection, Nothing, 16, Actor, Nothing, branchCondition)
                                    ' When a production book is configured, it is the only choice
@@ -240,12 +240,12 @@ Partial Public Class FrmOrderProduce
             ' book.
             BookName.Enabled = Not _bookFixed AndAlso _books.Count > 1
             'الإنتاج أكثر من المطلوب يحتاج صلاحية تجاوز الكمية المطلوبة.
-            Dim overdeliverKey As String = VelratoOrderWorkflowHost.PermissionKey(17, "overdeliver")
-            Dim overdeliverKeyReceipt As String = VelratoOrderWorkflowHost.PermissionKey(16, "overdeliver")
+            Dim overdeliverKey As String = SilaOrderWorkflowHost.PermissionKey(17, "overdeliver")
+            Dim overdeliverKeyReceipt As String = SilaOrderWorkflowHost.PermissionKey(16, "overdeliver")
             ' Either permission key grants overdelivery. An empty key counts as not granted. The
             ' flag is recomputed on every load.
-            _mayOverdeliver = (overdeliverKey <> String.Empty AndAlso VelratoOrderWorkflowHost.CanExecute(overdeliverKey)) OrElse
-                              (overdeliverKeyReceipt <> String.Empty AndAlso VelratoOrderWorkflowHost.CanExecute(overdeliverKeyReceipt))
+            _mayOverdeliver = (overdeliverKey <> String.Empty AndAlso SilaOrderWorkflowHost.CanExecute(overdeliverKey)) OrElse
+                              (overdeliverKeyReceipt <> String.Empty AndAlso SilaOrderWorkflowHost.CanExecute(overdeliverKeyReceipt))
 
             ' Invariant locale keeps decimal handling in the table independent of the user's
             ' culture. LineID and UnitFactor have no grid column and are carried only for the
@@ -298,12 +298,12 @@ Partial Public Class FrmOrderProduce
         For Each row As DataRow In values.Rows
             ' Both sides are rounded to 3 places, as the n3 format shows them. A prefilled ThisQty
             ' equal to the remaining then never fails the check over a digit the user cannot see.
-            Dim thisQty = Decimal.Round(VelratoOrderWorkflowSql.ToDec(row("ThisQty")), 3)
+            Dim thisQty = Decimal.Round(SilaOrderWorkflowSql.ToDec(row("ThisQty")), 3)
             If thisQty < 0D Then
                 DevExpress.XtraEditors.XtraMessageBox.Show(Me, "كمية الاستلام لا تكون سالبة.", "تسجيل إنتاج", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Return
             End If
-            Dim remainingQty = Decimal.Round(VelratoOrderWorkflowSql.ToDec(row("RemainingQty")), 3)
+            Dim remainingQty = Decimal.Round(SilaOrderWorkflowSql.ToDec(row("RemainingQty")), 3)
             ' Going above the remaining quantity is blocked unless `_mayOverdeliver` was granted
             ' at the last load. The first offending row stops the whole create, and nothing is
             ' sent.
@@ -313,7 +313,7 @@ Partial Public Class FrmOrderProduce
             End If
             ' Rows left at zero are skipped, so no document line is requested for them.
             If thisQty > 0D Then
-                Dim unitFactor = VelratoOrderWorkflowSql.ToDec(row("UnitFactor"))
+                Dim unitFactor = SilaOrderWorkflowSql.ToDec(row("UnitFactor"))
                 ' A factor of zero or less counts as 1, so a bad factor cannot zero out or negate
                 ' the quantity.
                 If unitFactor <= 0D Then unitFactor = 1D
@@ -321,7 +321,7 @@ Partial Public Class FrmOrderProduce
                 ' UnitFactor, rounded to 3 places. For example, 2.5 entered on a line with factor
                 ' 12 sends 30. The dictionary is keyed by LineID, so a repeated LineID keeps only
                 ' the last row's value.
-                quantities(VelratoOrderWorkflowSql.ToLong(row("LineID"))) = Decimal.Round(thisQty * unitFactor, 3)
+                quantities(SilaOrderWorkflowSql.ToLong(row("LineID"))) = Decimal.Round(thisQty * unitFactor, 3)
             End If
         Next
 

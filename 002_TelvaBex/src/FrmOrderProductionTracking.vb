@@ -83,16 +83,16 @@ Partial Public Class FrmOrderProductionTracking
             Dim targetSheetType As Integer = VelratoOrderDocumentFactory.TargetBookType( _
                 17, SilaDocumentLinkKind.Produce)
             If targetSheetType > 0 AndAlso VelratoPermissionEvaluator.CanExecuteDocument(targetSheetType, "Create", True) Then
-                Dim orderLinkKey As String = VelratoOrderWorkflowHost.PermissionKey(targetSheetType, "fromorder")
+                Dim orderLinkKey As String = SilaOrderWorkflowHost.PermissionKey(targetSheetType, "fromorder")
                 ' An empty link key means the production type needs no separate from-order
                 ' permission.
-                If orderLinkKey = String.Empty OrElse VelratoOrderWorkflowHost.CanExecute(orderLinkKey) Then
+                If orderLinkKey = String.Empty OrElse SilaOrderWorkflowHost.CanExecute(orderLinkKey) Then
                     Return True
                 End If
             End If
             ' Users without create-and-link rights can still qualify through the
             ' workorders.production.access permission.
-            Return VelratoOrderWorkflowHost.CanExecute("workorders.production.access")
+            Return SilaOrderWorkflowHost.CanExecute("workorders.production.access")
         Catch
             Return False
         End Try
@@ -119,9 +119,9 @@ Partial Public Class FrmOrderProductionTracking
            Me.BranchEditor.Text.Trim().Length > 0 Then
             lines.Add("الفرع: " & Me.BranchEditor.Text.Trim())
         End If
-        Dim fromLine As String = VelratoGridPrint.DateFilterLine("من تاريخ", Me.FromDate.EditValue)
+        Dim fromLine As String = SilaGridPrint.DateFilterLine("من تاريخ", Me.FromDate.EditValue)
         If fromLine.Length > 0 Then lines.Add(fromLine)
-        Dim toLine As String = VelratoGridPrint.DateFilterLine("إلى تاريخ", Me.ToDate.EditValue)
+        Dim toLine As String = SilaGridPrint.DateFilterLine("إلى تاريخ", Me.ToDate.EditValue)
         If toLine.Length > 0 Then lines.Add(toLine)
         If Me.StateEditor.Text.Trim().Length > 0 Then
             lines.Add("حالة الأمر: " & Me.StateEditor.Text.Trim())
@@ -244,7 +244,7 @@ Partial Public Class FrmOrderProductionTracking
         Try
             Using connection As New SqlConnection(OBJ.SQLconn.ConnectionString)
                 connection.Open()
-                itemName = Convert.ToString(VelratoOrderWorkflowSql.Scalar(connection, Nothing, _
+                itemName = Convert.ToString(SilaOrderWorkflowSql.Scalar(connection, Nothing, _
                     "SELECT TOP(1) ISNULL(ItemName,N'') FROM dbo.TblItem WHERE ItemID=@i", "@i", selectedItemId)).Trim()
             End Using
         Catch ex As Exception
@@ -278,7 +278,7 @@ Partial Public Class FrmOrderProductionTracking
 
     Private Sub BtnPrint_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BtnPrint.Click
         Dim frame As New VelratoReportFrameInfo()
-        frame.Title = VelratoGridPrint.TitleFromCaption(Me.Text)
+        frame.Title = SilaGridPrint.TitleFromCaption(Me.Text)
         frame.PrintedBy = Convert.ToString(UserCaption)
         frame.PrintedAt = Now
         ' Uses the filters from the last successful load, not the current editors, so the header
@@ -286,7 +286,7 @@ Partial Public Class FrmOrderProductionTracking
         For Each filterLine As String In _printFilterLines
             frame.FilterLines.Add(filterLine)
         Next
-        VelratoGridPrint.ShowPreview(Me.TrackingGrid, frame)
+        SilaGridPrint.ShowPreview(Me.TrackingGrid, frame)
     End Sub
 
     Private Sub BtnClose_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BtnClose.Click
@@ -347,7 +347,7 @@ Partial Public Class FrmOrderProductionTracking
             Dim data As Tuple(Of DataTable, DataTable) = Await Task.Run(Function()
                                                                             Using connection As New SqlConnection(connString)
                                                                                 connection.Open()
-                                                                                Dim books As DataTable = VelratoOrderWorkflowSql.Query(connection, Nothing, _
+                                                                                Dim books As DataTable = SilaOrderWorkflowSql.Query(connection, Nothing, _
                                                                                     "SELECT SheetID,ISNULL(SheetName,N'') AS SheetName FROM dbo.TblSheet" & _
                                                                                     " WHERE ISNULL(Del,0)<>1 AND DocumentType=17" & _
                                                                                     If(userNo = 0, "", " AND SheetID IN (SELECT SheetID FROM dbo.TblGroupAndSheet WHERE GroupNo=(SELECT GroupNo FROM dbo.TblUser WHERE UserNo=@user))") & _
@@ -358,9 +358,9 @@ Partial Public Class FrmOrderProductionTracking
                                                                                 ' table and the TblFatora.BranchID column exist.
                                                                                 ' Otherwise branches stays Nothing and the branch
                                                                                 ' filter is hidden.
-                                                                                If VelratoOrderWorkflowSql.ToInt(VelratoOrderWorkflowSql.Scalar(connection, Nothing, _
+                                                                                If SilaOrderWorkflowSql.ToInt(SilaOrderWorkflowSql.Scalar(connection, Nothing, _
                                                                                     "SELECT CASE WHEN OBJECT_ID(N'dbo.TblBranch',N'U') IS NULL OR COL_LENGTH(N'dbo.TblFatora',N'BranchID') IS NULL THEN 0 ELSE 1 END")) = 1 Then
-                                                                                    branches = VelratoOrderWorkflowSql.Query(connection, Nothing, _
+                                                                                    branches = SilaOrderWorkflowSql.Query(connection, Nothing, _
                                                                                         "SELECT BranchID,BranchName FROM dbo.TblBranch WHERE ISNULL(Del,0)=0 ORDER BY BranchID")
                                                                                 End If
                                                                                 Return Tuple.Create(books, branches)
@@ -484,7 +484,7 @@ Partial Public Class FrmOrderProductionTracking
                                                  Using connection As New SqlConnection(connString)
                                                      connection.Open()
                                                      Using tx As SqlTransaction = connection.BeginTransaction(IsolationLevel.ReadCommitted)
-                                                         Dim created As Long = VelratoOrderWorkOrderService.EnsureForOrder(connection, tx, bookNo, orderNo, userNo)
+                                                         Dim created As Long = SilaOrderWorkOrderService.EnsureForOrder(connection, tx, bookNo, orderNo, userNo)
                                                          tx.Commit()
                                                          Return created
                                                      End Using

@@ -120,7 +120,7 @@ Public Class FrmOrderQueue
     ' إظهار أعمدة قيم الشراء/المبيعات المالية في طابور الفواتير (المطلوب/المستلم/المفوتر/المتبقي) لمن يحقّ له سعر التكلفة...
     Private Shared Function QueueValuesAllowed() As Boolean
         Try
-            Return SilaSalesWorkspaceDataService.CanCurrentUserViewAmounts()
+            Return VelratoSalesWorkspaceDataService.CanCurrentUserViewAmounts()
         Catch
             Return False
         End Try
@@ -134,7 +134,7 @@ Public Class FrmOrderQueue
         Try
             ' A result of 0 or less means order type 17 has no produce target. The check then
             ' falls back to the production-access right.
-            Dim produceBook = SilaOrderDocumentFactory.TargetBookType(17, SilaDocumentLinkKind.Produce)
+            Dim produceBook = VelratoOrderDocumentFactory.TargetBookType(17, SilaDocumentLinkKind.Produce)
             If produceBook > 0 AndAlso SilaPermissionEvaluator.CanExecuteDocument(produceBook, "Create", True) Then
                 Dim fromOrder = SilaOrderWorkflowHost.PermissionKey(produceBook, "fromorder")
                 ' An empty key means no extra "from order" right is required beyond the Create
@@ -154,7 +154,7 @@ Public Class FrmOrderQueue
     End Function
 
     Private Shared Function CanCreateInvoice(orderBookType As Integer) As Boolean
-        Dim targetBook = SilaOrderDocumentFactory.TargetBookType(orderBookType, SilaDocumentLinkKind.Bill)
+        Dim targetBook = VelratoOrderDocumentFactory.TargetBookType(orderBookType, SilaDocumentLinkKind.Bill)
         If targetBook <= 0 OrElse Not SilaPermissionEvaluator.CanExecuteDocument(targetBook, "Create", True) Then Return False
         Dim fromOrder = SilaOrderWorkflowHost.PermissionKey(targetBook, "fromorder")
         ' Both the Create right on the target book and the "from order" key, when one exists, must
@@ -213,7 +213,7 @@ Public Class FrmOrderQueue
             .SelectedFatoraID = CLng(OBJ.ToDec(row("FatoraID"), Nothing)),
             .Text = Convert.ToString(row("SheetName"))
             }
-        SilaFormPlacement.CenterOnOwner(frm, Me, False)
+        VelratoFormPlacement.CenterOnOwner(frm, Me, False)
         frm.Show(Me)
     End Sub
 
@@ -225,7 +225,7 @@ Public Class FrmOrderQueue
         If row Is Nothing Then Return
         ' Modal: the user records production here and closes; then the queue is refreshed.
         Using frm As New FrmOrderProduce(CLng(OBJ.ToDec(row("SheetID"), Nothing)), CLng(OBJ.ToDec(row("FatoraID"), Nothing)))
-            SilaFormPlacement.CenterOnOwner(frm, Me, False)
+            VelratoFormPlacement.CenterOnOwner(frm, Me, False)
             ' The queue is refreshed after the dialog closes, whether or not production was
             ' recorded.
             frm.ShowDialog(Me)
@@ -245,7 +245,7 @@ Public Class FrmOrderQueue
         Dim message = If(Mode = SilaOrderQueueMode.Fulfil, "لا توجد أذونات معلّقة بانتظار التسليم أو الاستلام.",
                    If(Mode = SilaOrderQueueMode.Produce, "لا توجد أصناف إنتاج بانتظار التصنيع.",
                            "لا توجد أوامر بانتظار الفاتورة."))
-        Using emptyFont As New Font("Segoe UI", 12.0F, FontStyle.Regular), brush As New SolidBrush(SilaWorkspaceThemeHelper.GetMutedTextColor(SilaWorkspaceThemeHelper.WindowColor)), format As New StringFormat(StringFormatFlags.DirectionRightToLeft)
+        Using emptyFont As New Font("Segoe UI", 12.0F, FontStyle.Regular), brush As New SolidBrush(VelratoWorkspaceThemeHelper.GetMutedTextColor(VelratoWorkspaceThemeHelper.WindowColor)), format As New StringFormat(StringFormatFlags.DirectionRightToLeft)
             format.Alignment = StringAlignment.Center
             format.LineAlignment = StringAlignment.Center
             e.Graphics.DrawString(message, emptyFont, brush, New RectangleF(area.Left, area.Top, area.Width, area.Height), format)
@@ -285,9 +285,9 @@ Public Class FrmOrderQueue
         _version += 1
         Dim version = _version
         ' لقطة هوية المستخدم/الشركة على الخيط الحالي قبل الانتقال للخيط الخلفي ...
-        Dim company = SilaReadOnlyDataLoader.CaptureCompanySource()
+        Dim company = VelratoReadOnlyDataLoader.CaptureCompanySource()
         Dim userID As Long = CLng(OBJ.ToDec(User, Nothing))
-        Dim branchScope = SilaBranchScope.SheetCondition("BranchID")
+        Dim branchScope = VelratoBranchScope.SheetCondition("BranchID")
         Dim fulfilMode = Mode = SilaOrderQueueMode.Fulfil
         StatusLabel.Text = "جاري التحميل..."
         BtnRefresh.Enabled = False
@@ -295,7 +295,7 @@ Public Class FrmOrderQueue
         Try
             Dim table As DataTable
             If Mode = SilaOrderQueueMode.Produce Then
-                table = Await Task.Run(Function() SilaOrderWorkflowScreenService.LoadProduceQueue(company, userID, branchScope))
+                table = Await Task.Run(Function() VelratoOrderWorkflowScreenService.LoadProduceQueue(company, userID, branchScope))
             ElseIf fulfilMode Then
                 ' المخازن: نوع الإذن (التسليم/الاستلام/كلاهما) بحسب صلاحية المستخدم...
                 Dim fulfilType = If(SideEditor.SelectedIndex = 1, 15, If(SideEditor.SelectedIndex = 2, 16, 0))
@@ -309,7 +309,7 @@ Public Class FrmOrderQueue
                 ElseIf Not _allowedIssue AndAlso Not _allowedReceipt Then
                     table = New DataTable()
                 Else
-                    table = Await Task.Run(Function() SilaOrderWorkflowScreenService.LoadFulfilQueue(company, userID, fulfilType, branchScope))
+                    table = Await Task.Run(Function() VelratoOrderWorkflowScreenService.LoadFulfilQueue(company, userID, fulfilType, branchScope))
                     ' Walks backwards so RemoveAt does not shift the rows still to be checked.
                     For i As Integer = table.Rows.Count - 1 To 0 Step -1
                         Dim bt = CInt(OBJ.ToDec(table.Rows(i)("BookType"), Nothing))
@@ -325,7 +325,7 @@ Public Class FrmOrderQueue
                 ' This maps to the bill scope items: index 1 (purchases) passes 18, index 2
                 ' (sales) passes 17, and 0 covers both.
                 Dim side = If(SideEditor.SelectedIndex = 1, 18, If(SideEditor.SelectedIndex = 2, 17, 0))
-                table = Await Task.Run(Function() SilaOrderWorkflowScreenService.LoadBillQueue(company, userID, side, branchScope))
+                table = Await Task.Run(Function() VelratoOrderWorkflowScreenService.LoadBillQueue(company, userID, side, branchScope))
                 ' The amounts are cleared in the bound table itself, not only hidden in the grid,
                 ' so users without the amount right never receive the values.
                 If Not QueueValuesAllowed() Then
@@ -347,7 +347,7 @@ Public Class FrmOrderQueue
             QueueGrid.DataSource = table
             Dim label = If(fulfilMode, "الأذونات المعلّقة: ", If(Mode = SilaOrderQueueMode.Produce, "أوامر الإنتاج: ", "الأوامر: "))
             ' A notice is appended when the order workflow is turned off for this company.
-            StatusLabel.Text = label & table.Rows.Count.ToString("n0") & If(SilaOrderWorkflowSettings.IsEnabled(company), "", "    |    دورة الأوامر غير مفعّلة في «إعدادات النظام»")
+            StatusLabel.Text = label & table.Rows.Count.ToString("n0") & If(VelratoOrderWorkflowSettings.IsEnabled(company), "", "    |    دورة الأوامر غير مفعّلة في «إعدادات النظام»")
             If Mode = SilaOrderQueueMode.Bill Then UpdateInvoiceButton()
             If Mode = SilaOrderQueueMode.Produce Then UpdateProduceButton()
         Catch ex As Exception

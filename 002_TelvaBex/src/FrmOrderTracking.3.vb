@@ -15,7 +15,7 @@ Partial Public Class FrmOrderTracking
     Private Shared Function CanViewValues() As Boolean
         Try
             ' If the permission check throws, amounts are treated as not viewable.
-            Return SilaSalesWorkspaceDataService.CanCurrentUserViewAmounts()
+            Return VelratoSalesWorkspaceDataService.CanCurrentUserViewAmounts()
         Catch
             Return False
         End Try

@@ -64,7 +64,7 @@ Partial Public Class FrmOrderTracking
     Private Shared Function ProductionTrackingAllowed() As Boolean
         Try
             ' Either permission is enough, and any failure while checking counts as denied.
-            Return VelratoOrderWorkflowHost.CanExecute("workorders.reports.access") _
+            Return SilaOrderWorkflowHost.CanExecute("workorders.reports.access") _
                 OrElse VelratoPermissionEvaluator.CanExecuteDocument(17L, "Access", True)
         Catch
             Return False
@@ -109,9 +109,9 @@ Partial Public Class FrmOrderTracking
             Lines.Add("الفرع: " & BranchEditor.Text.Trim())
         End If
         ' An empty result from DateFilterLine means no date was set, and no line is added.
-        Dim FromLine As String = VelratoGridPrint.DateFilterLine("من تاريخ", FromDate.EditValue)
+        Dim FromLine As String = SilaGridPrint.DateFilterLine("من تاريخ", FromDate.EditValue)
         If FromLine.Length > 0 Then Lines.Add(FromLine)
-        Dim ToLine As String = VelratoGridPrint.DateFilterLine("إلى تاريخ", ToDate.EditValue)
+        Dim ToLine As String = SilaGridPrint.DateFilterLine("إلى تاريخ", ToDate.EditValue)
         If ToLine.Length > 0 Then Lines.Add(ToLine)
         If StateEditor.SelectedIndex > 0 Then Lines.Add("حالة الأمر: " & StateEditor.Text.Trim())
         If LateOnly.Checked Then Lines.Add("المتأخرة فقط: نعم")
@@ -563,8 +563,8 @@ Partial Public Class FrmOrderTracking
 
     Private Sub ResetTemplates()
         Try
-            VelratoScreenLayoutMenuHelper.ResetOriginalLayoutForView(Me, OrdersView)
-            VelratoScreenLayoutMenuHelper.ResetOriginalLayoutForView(Me, LinesView)
+            SilaScreenLayoutMenuHelper.ResetOriginalLayoutForView(Me, OrdersView)
+            SilaScreenLayoutMenuHelper.ResetOriginalLayoutForView(Me, LinesView)
             _currentTemplateName = "الإفتراضي"
             StatusLabel.Text = "استعادت الشاشة تصميمها الأصلي."
         Catch ex As Exception

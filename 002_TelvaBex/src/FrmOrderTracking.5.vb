@@ -89,8 +89,8 @@ Partial Public Class FrmOrderTracking
         End If
 
         ' سجل حركة المستند
-        If SilaDocumentHistory.CanView() Then
-            Dim historyItem As New DXMenuItem("سجل حركة المستند", Sub(sender2, e2) SilaDocumentHistory.ShowHistory(sheetId, fatoraId, Me))
+        If VelratoDocumentHistory.CanView() Then
+            Dim historyItem As New DXMenuItem("سجل حركة المستند", Sub(sender2, e2) VelratoDocumentHistory.ShowHistory(sheetId, fatoraId, Me))
             historyItem.SvgImage = MenuSvg("DocumentHistorySvg")
             historyItem.BeginGroup = firstSeparator
             e.Menu.Items.Add(historyItem)
@@ -242,7 +242,7 @@ Partial Public Class FrmOrderTracking
                 frm.ShowDialog(Me)
             End Using
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "OrderTracking.Detail", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "OrderTracking.Detail", "", Nothing)
             StatusLabel.Text = "تعذر فتح حركة المخزون للأمر. أعد المحاولة."
         End Try
     End Sub
@@ -256,7 +256,7 @@ Partial Public Class FrmOrderTracking
                 frm.ShowDialog(Me)
             End Using
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "OrderTracking.Detail", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "OrderTracking.Detail", "", Nothing)
             StatusLabel.Text = "تعذر فتح أمر العمل. أعد المحاولة."
         End Try
     End Sub
@@ -270,7 +270,7 @@ Partial Public Class FrmOrderTracking
             frm.InitialCustomerTreeID = treeId
             frm.InitialCustomerName = treeName
         End If
-        SilaFormPlacement.CenterOnOwner(frm, Me, False)
+        VelratoFormPlacement.CenterOnOwner(frm, Me, False)
         frm.Show(Me)
     End Sub
 
@@ -285,7 +285,7 @@ Partial Public Class FrmOrderTracking
                 frm.ShowDialog(Me)
             End Using
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "OrderTracking.Detail", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "OrderTracking.Detail", "", Nothing)
             StatusLabel.Text = "تعذر فتح حركة الصنف. أعد المحاولة."
         End Try
     End Sub
@@ -300,7 +300,7 @@ Partial Public Class FrmOrderTracking
                 frm.ShowDialog(Me)
             End Using
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "OrderTracking.Detail", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "OrderTracking.Detail", "", Nothing)
             StatusLabel.Text = "تعذر فتح بطاقة الصنف. أعد المحاولة."
         End Try
     End Sub
@@ -364,7 +364,7 @@ Partial Public Class FrmOrderTracking
                 End Using
                 StatusLabel.Text = "تم تصدير تفاصيل الأمر إلى " & dialog.FileName
             Catch ex As Exception
-                SilaFailureDiagnostics.Capture(ex, "OrderTracking.Detail", "", Nothing)
+                VelratoFailureDiagnostics.Capture(ex, "OrderTracking.Detail", "", Nothing)
                 StatusLabel.Text = "تعذر التصدير. أعد المحاولة."
             End Try
         End Using
@@ -382,8 +382,8 @@ Partial Public Class FrmOrderTracking
         End If
         ' The background is 22% of the way from the window color toward the warning color. The
         ' text color is then picked to stay readable on it.
-        e.Appearance.BackColor = SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor, SilaWorkspaceThemeHelper.WarningColor, 0.22F)
-        e.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetTextColor(e.Appearance.BackColor)
+        e.Appearance.BackColor = VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, VelratoWorkspaceThemeHelper.WarningColor, 0.22F)
+        e.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetTextColor(e.Appearance.BackColor)
     End Sub
 
     ''' <summary>يلوّن خلايا أعمدة الفرق ونسبة الإنجاز: الفرق الموجب والسالب، والنسبة إن تجاوزت 100%.</summary>
@@ -481,7 +481,7 @@ Partial Public Class FrmOrderTracking
                 End If
                 StatusLabel.Text = "تم التصدير إلى " & dialog.FileName
             Catch ex As Exception
-                SilaFailureDiagnostics.Capture(ex, "OrderTracking.Detail", "", Nothing)
+                VelratoFailureDiagnostics.Capture(ex, "OrderTracking.Detail", "", Nothing)
                 StatusLabel.Text = "تعذر التصدير. أعد المحاولة."
             End Try
         End Using

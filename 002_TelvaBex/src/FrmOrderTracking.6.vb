@@ -28,7 +28,7 @@ Partial Public Class FrmOrderTracking
         ' These values are read on the UI thread before the work moves to the background.
         Dim con As String = OBJ.SQLconn.ConnectionString
         Dim userNo As Long = CLng(OBJ.ToDec(User, Nothing))
-        Dim scope As String = SilaBranchScope.SheetCondition("BranchID")
+        Dim scope As String = VelratoBranchScope.SheetCondition("BranchID")
         Try
             Dim result = Await Task.Run(Function()
                                             Return SilaOrderTrackingRepository.GetLookups(con, userNo, scope)
@@ -37,7 +37,7 @@ Partial Public Class FrmOrderTracking
             If IsDisposed Then Return
             BookEditor.Properties.DataSource = result.Item1
             Dim byBranch As Boolean = result.Item2 IsNot Nothing AndAlso
-                                      result.Item2.Rows.Count > 0 AndAlso SilaBranchSettings.IsEnabled()
+                                      result.Item2.Rows.Count > 0 AndAlso VelratoBranchSettings.IsEnabled()
             BranchEditor.Properties.DataSource = result.Item2
             BranchEditor.Visible = byBranch
             BranchCaption.Visible = byBranch
@@ -71,10 +71,10 @@ Partial Public Class FrmOrderTracking
         ' A hidden branch editor always gives 0.
         filter.BranchID = If(BranchEditor.Visible AndAlso BranchEditor.EditValue IsNot Nothing AndAlso Not IsDBNull(BranchEditor.EditValue), CLng(OBJ.ToDec(BranchEditor.EditValue, Nothing)), 0)
         filter.UserNo = CLng(OBJ.ToDec(User, Nothing))
-        filter.SheetCondition = SilaBranchScope.SheetCondition("BranchID")
+        filter.SheetCondition = VelratoBranchScope.SheetCondition("BranchID")
         If FromDate.EditValue IsNot Nothing AndAlso Not IsDBNull(FromDate.EditValue) Then filter.FromDate = CDate(FromDate.EditValue)
         If ToDate.EditValue IsNot Nothing AndAlso Not IsDBNull(ToDate.EditValue) Then filter.ToDate = CDate(ToDate.EditValue)
-        Dim connectionString As String = SilaReadOnlyDataLoader.CaptureCompanySource()
+        Dim connectionString As String = VelratoReadOnlyDataLoader.CaptureCompanySource()
         StatusLabel.Text = "جاري التحميل..."
         BtnShow.Enabled = False
         Try
@@ -108,7 +108,7 @@ Partial Public Class FrmOrderTracking
             Dim lateCount As Integer = table.Rows.Cast(Of System.Data.DataRow)().Where(Function(row) CBool(row("IsLate"))).Count()
             StatusLabel.Text = "الأوامر: " & table.Rows.Count &
                 "    |    المتأخرة: " & lateCount &
-                If(SilaOrderWorkflowSettings.IsEnabled(connectionString),
+                If(VelratoOrderWorkflowSettings.IsEnabled(connectionString),
                    "",
                    "    |    دورة الأوامر غير مفعّلة في «إعدادات النظام»")
             ' This call is not awaited. The Finally block runs while the lines are still loading,
@@ -127,7 +127,7 @@ Partial Public Class FrmOrderTracking
     '  تحميل تفاصيل الأسطر بعد تحميل الرأس
     '================================================================
     Private Async Sub LoadLinesAsync(filter As SilaOrderTrackingFilter, version As Integer)
-        Dim connectionString As String = SilaReadOnlyDataLoader.CaptureCompanySource()
+        Dim connectionString As String = VelratoReadOnlyDataLoader.CaptureCompanySource()
         ' The flag is copied here so the background task does not read the form field.
         Dim masterMode As Boolean = _showValues
         Try
@@ -146,7 +146,7 @@ Partial Public Class FrmOrderTracking
             ' A failure from an older request is dropped quietly so it does not overwrite the
             ' status of the newer load.
             If IsDisposed OrElse version <> _version Then Return
-            SilaFailureDiagnostics.Capture(ex, "OrderTracking.Detail", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "OrderTracking.Detail", "", Nothing)
             StatusLabel.Text = "تعذر تحميل تفاصيل السطور. أعد المحاولة."
         End Try
     End Sub

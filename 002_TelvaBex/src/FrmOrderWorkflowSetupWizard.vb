@@ -4,7 +4,7 @@ Imports DevExpress.XtraGrid.Columns
 Imports DevExpress.XtraGrid.Views.Base
 Imports DevExpress.XtraTab
 
-Imports TelvaBex.SilaOrderWorkflowSetupService
+Imports TelvaBex.VelratoOrderWorkflowSetupService
 
 Partial Public Class FrmOrderWorkflowSetupWizard
 
@@ -31,7 +31,7 @@ Partial Public Class FrmOrderWorkflowSetupWizard
     End Function
 
     Private Shared Function ConnectionString() As String
-        Return SilaFinancialStatementsSchemaService.ResolveConnectionString("")
+        Return VelratoFinancialStatementsSchemaService.ResolveConnectionString("")
     End Function
 
     Private Shared Function LoadSvg(ByVal resources As System.ComponentModel.ComponentResourceManager, ByVal key As String) As DevExpress.Utils.Svg.SvgImage
@@ -374,7 +374,7 @@ Partial Public Class FrmOrderWorkflowSetupWizard
     Private Sub FrmOrderWorkflowSetupWizard_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         ' Esc closes only with no modifier keys and only when SilaEscClose allows it. The
         ' designer's KeyPreview lets the form see the key before the focused control does.
-        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = 0 AndAlso SilaEscClose.ShouldClose(Me) Then
+        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = 0 AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Me.Close()
         End If

@@ -236,7 +236,7 @@ Partial Public Class FrmParty
     ''' </summary>
     Private Sub PartyFormShown(sender As Object, e As EventArgs) Handles MyBase.Shown
         Try
-            If Not VelratoPartyService.SchemaReady(Cs()) Then
+            If Not SilaPartyService.SchemaReady(Cs()) Then
                 Throw New InvalidOperationException("يلزم تطبيق تحديث قاعدة الشركة لإتاحة بطاقة الأستاذ المساعد.")
             End If
             Dim permission As String = EntryPermission.Trim()
@@ -270,7 +270,7 @@ Partial Public Class FrmParty
             If _pendingPartyID > 0 Then
                 LocateParty(_pendingPartyID)
             ElseIf _pendingTreeID > 0 Then
-                Dim existingParty As Long = VelratoPartyService.FindByTreeID(Cs(), _pendingTreeID)
+                Dim existingParty As Long = SilaPartyService.FindByTreeID(Cs(), _pendingTreeID)
                 If existingParty > 0 Then
                     LocateParty(existingParty)
                 Else
@@ -305,9 +305,9 @@ Partial Public Class FrmParty
         Using connection As New SqlConnection(Cs())
             connection.Open()
             Dim accountName As String = Convert.ToString(OBJ.GetValue("SELECT TreeName FROM TblTree WHERE TreeID=" & _pendingTreeID.ToString(System.Globalization.CultureInfo.InvariantCulture), "TreeName"))
-            If _canCustomer AndAlso VelratoPartyService.ValidateLink(connection, Nothing, _pendingTreeID, "Customer") = "" Then
+            If _canCustomer AndAlso SilaPartyService.ValidateLink(connection, Nothing, _pendingTreeID, "Customer") = "" Then
                 SetAccount("Customer", _pendingTreeID)
-            ElseIf _canSupplier AndAlso VelratoPartyService.ValidateLink(connection, Nothing, _pendingTreeID, "Supplier") = "" Then
+            ElseIf _canSupplier AndAlso SilaPartyService.ValidateLink(connection, Nothing, _pendingTreeID, "Supplier") = "" Then
                 SetAccount("Supplier", _pendingTreeID)
             End If
             ' The name is set after SetAccount, so the plain TreeName replaces the "number - name"
@@ -321,7 +321,7 @@ Partial Public Class FrmParty
         Using save = SaveStatus.BeginLoading()
             _partyReloadDepth += 1
             Try
-                Grid.DataSource = VelratoPartyService.ReadParties(Cs())
+                Grid.DataSource = SilaPartyService.ReadParties(Cs())
                 View.Columns.ColumnByFieldName("CustomerName").Visible = _canCustomer AndAlso Not _generalCardMode
                 View.Columns.ColumnByFieldName("CustomerBalance").Visible = _canCustomer AndAlso Not _generalCardMode
                 View.Columns.ColumnByFieldName("SupplierName").Visible = _canSupplier AndAlso Not _generalCardMode
@@ -380,14 +380,14 @@ Partial Public Class FrmParty
                     SetAccount("Supplier", OBJ.ToDec(linksTable.Rows(0)("SupplierTreeID"), Nothing))
                 End If
             End If
-            CreditInfo.Text = VelratoPartyService.CreditInfo(Cs(), IdValue(CustomerTreeID))
-            _contacts = VelratoPartyService.LoadContacts(Cs(), _selectedId)
+            CreditInfo.Text = SilaPartyService.CreditInfo(Cs(), IdValue(CustomerTreeID))
+            _contacts = SilaPartyService.LoadContacts(Cs(), _selectedId)
             ContactsGrid.DataSource = _contacts : StatementGrid.DataSource = Nothing
             StatusLabel.Text = "تعديل بطاقة «" & PartyName.Text.Trim() & "». غيّر البيانات أو جهات الاتصال ثم التخزين (F10)."
             Attachments.Bind(55555555L, _selectedId, PartyName.Text.Trim(), "party")
             ' The customer file is offered when a customer account is linked, or when no supplier
             ' is linked. It is hidden only for supplier-only cards.
-            BtnCustomerFile.Visible = VelratoCrmDesktop.Available() AndAlso (IdValue(CustomerTreeID) > 0 OrElse IdValue(SupplierTreeID) <= 0)
+            BtnCustomerFile.Visible = SilaCrmDesktop.Available() AndAlso (IdValue(CustomerTreeID) > 0 OrElse IdValue(SupplierTreeID) <= 0)
             ' Only after everything above succeeds does the card count as loaded.
             ReloadPartyAccounts() : _partyLoadedId = _selectedId
         End Using
@@ -433,9 +433,9 @@ Partial Public Class FrmParty
             PartyName.Text = "" : TaxNo.Text = "" : Email.Text = "" : Phone2.Text = "" : Note.Text = ""
             CustomerTreeID.Text = "" : CustomerName.Text = "" : SupplierTreeID.Text = "" : SupplierName.Text = ""
             CustomerBalance.Text = "" : SupplierBalance.Text = "" : CreditInfo.Text = ""
-            _contacts = VelratoPartyService.EmptyContacts() : ContactsGrid.DataSource = _contacts : StatementGrid.DataSource = Nothing : Attachments.Clear()
+            _contacts = SilaPartyService.EmptyContacts() : ContactsGrid.DataSource = _contacts : StatementGrid.DataSource = Nothing : Attachments.Clear()
             BtnCustomerFile.Visible = False
-            StatusLabel.Text = If(VelratoSubLedgerSettings.IsEnabled(),
+            StatusLabel.Text = If(SilaSubLedgerSettings.IsEnabled(),
                 "أدخل اسم البطاقة وبياناتها ثم التخزين (F10). من «حسابات البطاقة» اختر الاستخدام المالي المناسب.",
                 "أدخل اسم الجهة واربط حساب العميل وحساب المورد (أو أنشئهما بـ +) ثم التخزين (F10).")
             PartyName.Focus()
@@ -473,14 +473,14 @@ Partial Public Class FrmParty
             ' Commits a contact cell that is still being edited, and the current row, into
             ' _contacts. Without it, the last typed value would be missing from the save.
             ContactsView.CloseEditor() : ContactsView.UpdateCurrentRow()
-            Dim saved As New VelratoPartyRecord() With {.PartyID = _selectedId, .PartyName = PartyName.Text, .TaxNo = TaxNo.Text, .Email = Email.Text,
+            Dim saved As New SilaPartyRecord() With {.PartyID = _selectedId, .PartyName = PartyName.Text, .TaxNo = TaxNo.Text, .Email = Email.Text,
                 .Phone2 = Phone2.Text, .Note = Note.Text, .CustomerTreeID = IdValue(CustomerTreeID), .SupplierTreeID = IdValue(SupplierTreeID)}
             ' This is decided before the save, because _selectedId is overwritten with the
             ' returned id right after.
             Dim inserted As Boolean = _selectedId = 0
             Dim sourceCompany As String = Cs()
             operation = SaveStatus.BeginOperation()
-            Dim partyId As Long = VelratoPartyService.Save(sourceCompany, saved, _contacts, UserNumber())
+            Dim partyId As Long = SilaPartyService.Save(sourceCompany, saved, _contacts, UserNumber())
             ' The id and company are recorded before anything else can fail. From here until the
             ' reload below shows this exact card, another Save only reopens it and never inserts a
             ' second copy.
@@ -502,7 +502,7 @@ Partial Public Class FrmParty
             ' When opened as a picker, the caller reads SavedPartyID after the dialog closes with
             ' OK.
             If ReturnSavedPartyOnSave Then DialogResult = DialogResult.OK : Close()
-        Catch unknown As VelratoPartySaveUnknownException
+        Catch unknown As SilaPartySaveUnknownException
             ' The service could not tell whether the save was committed. This flag blocks Save,
             ' New and Delete so the same card cannot be inserted twice. Nothing in this form
             ' clears the flag.
@@ -528,7 +528,7 @@ Partial Public Class FrmParty
             End If
             Dim cardName = PartyName.Text.Trim()
             If DevExpress.XtraEditors.XtraMessageBox.Show(Me, "هل تريد حذف البطاقة «" & cardName & "» وجميع حساباتها غير المستخدمة؟ إذا وُجدت حركة أو ارتباطات تبقى البطاقة وحساباتها محفوظة.", Text, MessageBoxButtons.YesNo, MessageBoxIcon.Warning) <> DialogResult.Yes Then Return
-            Dim partyId As Long = _selectedId : VelratoPartyService.Delete(Cs(), partyId, UserNumber())
+            Dim partyId As Long = _selectedId : SilaPartyService.Delete(Cs(), partyId, UserNumber())
             SetUserHistory(0, partyId, "حذف بطاقة الأستاذ المساعد", "حذف بطاقة الأستاذ المساعد [ " & partyId & " - " & cardName & " ] عند الساعة: " & Now & " ")
             ReloadParties(0) : NewParty() : StatusLabel.Text = "حُذفت البطاقة «" & cardName & "» وحساباتها غير المستخدمة."
         Catch ex As Exception
@@ -546,7 +546,7 @@ Partial Public Class FrmParty
             ' Iterates over a copy because removing rows from the collection being enumerated
             ' would throw.
             For Each staleRow As DataRow In accountTable.Rows.Cast(Of DataRow)().ToList()
-                If Not VelratoSubLedgerPickPolicy.CanPickType(VelratoSubLedgerControlService.PartyTypePermission(Convert.ToString(staleRow("PartyType"), System.Globalization.CultureInfo.InvariantCulture))) Then
+                If Not VelratoSubLedgerPickPolicy.CanPickType(SilaSubLedgerControlService.PartyTypePermission(Convert.ToString(staleRow("PartyType"), System.Globalization.CultureInfo.InvariantCulture))) Then
                     accountTable.Rows.Remove(staleRow)
                 End If
             Next
@@ -573,7 +573,7 @@ Partial Public Class FrmParty
             Using picker As New FrmPartyControlPick() With {.Kind = FrmPartyControlPick.PickKind.Control, .PartyName = PartyName.Text}
                 For Each one In eligible
                     picker.Items.Add(New FrmPartyControlPick.PickItem() With {.Key = one.TreeID, .Caption = one.DisplayName,
-                        .TypeCaption = VelratoSubLedgerControlService.PartyTypeCaption(one.PartyType)})
+                        .TypeCaption = SilaSubLedgerControlService.PartyTypeCaption(one.PartyType)})
                 Next
                 If picker.ShowDialog(Me) <> DialogResult.OK Then Return
                 ' The chosen key always comes from eligible, so First finds it.
@@ -594,13 +594,13 @@ Partial Public Class FrmParty
             If Not VelratoPartyLinkService.Active() Then Return
             Dim account As DataRow = AccountsView.GetFocusedDataRow() : If account Is Nothing Then Return
             Dim partyType As String = Convert.ToString(account("PartyType"), System.Globalization.CultureInfo.InvariantCulture)
-            Dim permission As String = VelratoSubLedgerControlService.PartyTypePermission(partyType)
+            Dim permission As String = SilaSubLedgerControlService.PartyTypePermission(partyType)
             ' Account types the user may not create are ignored without a message.
             If Not FrmSearchTree.CanCreateAccountType(permission) Then Return
             Dim treeId As Long = Convert.ToInt64(account("TreeID"), System.Globalization.CultureInfo.InvariantCulture)
-            Using full As FrmAccountCard = VelratoAccountScreens.CreateCard(permission)
+            Using full As FrmAccountCard = SilaAccountScreens.CreateCard(permission)
                 full.TempParentTreeID = Convert.ToInt64(account("TreeParentID"), System.Globalization.CultureInfo.InvariantCulture) : full.EntryLicensePermission = permission
-                full.Name = "بطاقة الحساب الكاملة" : full.Text = "بيانات حساب " & VelratoSubLedgerControlService.PartyTypeCaption(partyType)
+                full.Name = "بطاقة الحساب الكاملة" : full.Text = "بيانات حساب " & SilaSubLedgerControlService.PartyTypeCaption(partyType)
                 full.MinimizeBox = False : full.ForceEmployeeTab = String.Equals(partyType, "Employee", StringComparison.OrdinalIgnoreCase)
                 ' The record is opened only once the card is shown.
                 AddHandler full.Shown, Sub()
@@ -661,7 +661,7 @@ Partial Public Class FrmParty
     ' حسابات الإجمالي المخوّلة لنوع التحليل نفسه.
     Private Function Roots(ByVal partyType As String) As List(Of Long)
         Using connection As New SqlConnection(Cs())
-            connection.Open() : Return VelratoPartyService.AccountRoots(connection, Nothing, partyType)
+            connection.Open() : Return SilaPartyService.AccountRoots(connection, Nothing, partyType)
         End Using
     End Function
 
@@ -681,7 +681,7 @@ Partial Public Class FrmParty
     Private Sub CreateAccount(ByVal partyType As String)
         ' A configured control account of this type is preferred. Otherwise the first allowed root
         ' is used, and 0 from an empty list means none is defined.
-        Dim control = VelratoSubLedgerControlService.LoadControls(Cs()).FirstOrDefault(Function(c) c.PartyType = partyType)
+        Dim control = SilaSubLedgerControlService.LoadControls(Cs()).FirstOrDefault(Function(c) c.PartyType = partyType)
         If control Is Nothing Then
             Dim parentId = Roots(partyType).FirstOrDefault()
             If parentId <= 0 Then StatusLabel.Text = "لم يُحدَّد حساب " & If(partyType = "Customer", "العملاء", "الموردين") & " الرئيسي. حدّده من «إعدادات دليل الحسابات»." : Return
@@ -709,7 +709,7 @@ Partial Public Class FrmParty
         End If
         If partyType = "Customer" Then
             CustomerTreeID.Text = If(treeID > 0, treeID.ToString(System.Globalization.CultureInfo.InvariantCulture), "")
-            CustomerName.Text = accountName : CustomerBalance.Text = balance : CreditInfo.Text = VelratoPartyService.CreditInfo(Cs(), treeID)
+            CustomerName.Text = accountName : CustomerBalance.Text = balance : CreditInfo.Text = SilaPartyService.CreditInfo(Cs(), treeID)
         Else
             SupplierTreeID.Text = If(treeID > 0, treeID.ToString(System.Globalization.CultureInfo.InvariantCulture), "")
             SupplierName.Text = accountName : SupplierBalance.Text = balance
@@ -749,8 +749,8 @@ Partial Public Class FrmParty
             ' An empty date leaves that end open. Equal dates are allowed.
             If periodStart.HasValue AndAlso periodEnd.HasValue AndAlso periodStart.Value > periodEnd.Value Then StatusLabel.Text = "حدد فترة صحيحة." : Return
             Dim result As DataTable = If(partyMode,
-                VelratoPartyService.LoadPartyStatement(Cs(), _selectedId, periodStart, periodEnd),
-                VelratoPartyService.LoadStatement(Cs(), linked, periodStart, periodEnd))
+                SilaPartyService.LoadPartyStatement(Cs(), _selectedId, periodStart, periodEnd),
+                SilaPartyService.LoadStatement(Cs(), linked, periodStart, periodEnd))
             StatementGrid.DataSource = result : Tabs.SelectedTabPage = StatementPage
             If partyMode Then
                 StatusLabel.Text = "الكشف الموحد: سطور " & result.Rows.Count.ToString("n0", System.Globalization.CultureInfo.CurrentCulture) & ". " & GroupClosingsText(result, " | ")
@@ -784,7 +784,7 @@ Partial Public Class FrmParty
             ' Groups are keyed by currency id, while the label uses the currency name.
             If seen.Add(partyType & "|" & Convert.ToString(currentRow("CurrID"), System.Globalization.CultureInfo.InvariantCulture)) Then
                 Dim closing As Decimal = Convert.ToDecimal(currentRow("Melsavel"), System.Globalization.CultureInfo.InvariantCulture)
-                values.Insert(0, VelratoSubLedgerControlService.PartyTypeCaption(partyType) & If(currencyName = "", "", " (" & currencyName & ")") & ": " &
+                values.Insert(0, SilaSubLedgerControlService.PartyTypeCaption(partyType) & If(currencyName = "", "", " (" & currencyName & ")") & ": " &
                     Math.Abs(closing).ToString("n3", System.Globalization.CultureInfo.CurrentCulture) & If(closing > 0, " على الجهة", If(closing < 0, " للجهة", "")))
             End If
         Next
@@ -860,7 +860,7 @@ Partial Public Class FrmParty
         Dim printing As New DevExpress.XtraPrinting.PrintingSystem(), link As New DevExpress.XtraPrinting.PrintableComponentLink(printing) : printing.Links.Add(link)
         ' Any tab other than Contacts prints the party register.
         Dim selected As DevExpress.XtraGrid.GridControl = If(Tabs.SelectedTabPage Is ContactsPage, ContactsGrid, Grid) : link.Component = selected
-        VelratoGridPrint.PrepareRightToLeft(link) : link.RightToLeftLayout = True
+        SilaGridPrint.PrepareRightToLeft(link) : link.RightToLeftLayout = True
         Dim frame As New VelratoReportFrameInfo() With {.Title = "البطاقات الموحدة للعملاء والموردين", .PrintedBy = Convert.ToString(UserCaption), .PrintedAt = Now}
         frame.AddFilter("القائمة", Tabs.SelectedTabPage.Text) : frame.AddGridFilter(selected) : VelratoReportFrame.Apply(link, frame)
         printing.ExportOptions.PrintPreview.DefaultFileName = "البطاقات الموحدة" : link.CreateDocument()
@@ -910,7 +910,7 @@ Partial Public Class FrmParty
             Dim supplierId As Long = IdValue(SupplierTreeID)
             ' The proposal uses today's balances in the system currency, and its Amount is the
             ' upper bound of the offset.
-            Dim proposal As VelratoPartyOffsetProposal = VelratoPartyService.ProposeOffset(Cs(), customerId, supplierId, Date.Today, OBJ.ToDec(SysCurrID, Nothing))
+            Dim proposal As SilaPartyOffsetProposal = SilaPartyService.ProposeOffset(Cs(), customerId, supplierId, Date.Today, OBJ.ToDec(SysCurrID, Nothing))
             If Not proposal.CanOffset Then
                 StatusLabel.Text = proposal.Reason
                 DevExpress.XtraEditors.XtraMessageBox.Show(Me, proposal.Reason, Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -940,7 +940,7 @@ Partial Public Class FrmParty
             If sheetId < 0 Then Return
             Dim offsetNote As String = "مقاصة بين حساب العميل وحساب المورد للجهة: " & PartyName.Text.Trim()
             Dim post As FendaTraedAssetPostResult = FendaTraedAssetPostingService.PostJournal(
-                VelratoPartyService.OffsetLines(customerId, supplierId, amount, UserCostCenter(), offsetNote), Date.Today, offsetNote, 1, sheetId, False)
+                SilaPartyService.OffsetLines(customerId, supplierId, amount, UserCostCenter(), offsetNote), Date.Today, offsetNote, 1, sheetId, False)
             If Not post.Success Then Throw New InvalidOperationException(post.ErrorMessage)
             SetUserHistory(0, post.QaidID, "مقاصة بطاقة الأستاذ المساعد",
                 "إنشاء قيد مقاصة مسودة رقم [ " & post.QaidID & " ] بمبلغ " & amount.ToString("n3", System.Globalization.CultureInfo.InvariantCulture) &

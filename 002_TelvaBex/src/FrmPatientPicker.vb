@@ -338,7 +338,7 @@ Public Class FrmPatientPicker
     End Function
 
     Private Sub SearchTyping_KeyPress(sender As Object, e As KeyPressEventArgs) Handles View.KeyPress
-        VelratoSearchTyping.Redirect(View, SearchText, e)
+        SilaSearchTyping.Redirect(View, SearchText, e)
     End Sub
 
     ''' <summary>

@@ -67,7 +67,7 @@ Partial Public Class FrmPayrollRun
         ' Wire the header classification editor. The identity reader
         ' follows the active view and the current run id, so the
         ' correct record is picked up across view switches.
-        SilaDocumentClassificationBinding.Attach(
+        VelratoDocumentClassificationBinding.Attach(
             Me,
             ClassificationEditor,
             Function() New VelratoDocumentClassificationIdentity("payroll",
@@ -85,7 +85,7 @@ Partial Public Class FrmPayrollRun
     Private Sub LoadClassificationForView()
         Dim lvl As SilaDocumentClassificationLevel = SilaDocumentClassificationLevel.Normal
         If CurrentView = ViewLines AndAlso _currentRunId <> 0 Then
-            lvl = SilaDocumentClassificationFamilies.ReadLevel(
+            lvl = VelratoDocumentClassificationFamilies.ReadLevel(
                 "TblPayrollRun", "PayrollRunID", _currentRunId)
         End If
         ClassificationEditor.Level = lvl

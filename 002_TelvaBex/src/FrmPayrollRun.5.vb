@@ -63,8 +63,8 @@ Partial Public Class FrmPayrollRun
         ' key is not "0", books are sorted by branch first.
         Fr.Query = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5 " &
                    "FROM TblSheet WHERE ISNULL(Del,0)<>1 AND DocumentType=11 AND ISNULL(TblNoName,'')<>'' " &
-                   SilaBranchScope.BookCondition("BranchID") &
-                   "ORDER BY " & If(SilaBranchScope.BookOrderKey("BranchID") <> "0", SilaBranchScope.BookOrderKey("BranchID") & ", ", "") & "SheetID"
+                   VelratoBranchScope.BookCondition("BranchID") &
+                   "ORDER BY " & If(VelratoBranchScope.BookOrderKey("BranchID") <> "0", VelratoBranchScope.BookOrderKey("BranchID") & ", ", "") & "SheetID"
         Fr.ShowDialog()
         ' -1 means the user closed the search without choosing. 0 means no books exist, so callers
         ' can tell the two cases apart.

@@ -29,7 +29,7 @@ Public Class FrmPermissionExplorer
 
     Private Sub FrmPermissionExplorer_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' This only hides the buttons. The click handlers themselves do not repeat the check.
-        Dim isAdmin As Boolean = VelratoWorkspaceEffectiveAccessPolicy.IsAdministrator(
+        Dim isAdmin As Boolean = SilaWorkspaceEffectiveAccessPolicy.IsAdministrator(
             VelratoWorkspaceAuthorizationService.CurrentUserNumber())
         ' Enforcement buttons are administrator-only.
         BtnEnableV2.Visible = isAdmin
@@ -161,7 +161,7 @@ Public Class FrmPermissionExplorer
         Else
             Try
                 Cursor = Cursors.WaitCursor
-                Explanations = VelratoPermissionDiagnostics.ExplainUser(userNo, Nothing)
+                Explanations = SilaPermissionDiagnostics.ExplainUser(userNo, Nothing)
             Catch ex As Exception
                 ' On failure the list is emptied, so the grid cannot keep showing the previous
                 ' user's rows.
@@ -213,7 +213,7 @@ Public Class FrmPermissionExplorer
         Try
             ' Any failure reading the state counts as NotMigrated, which disables both the enable
             ' and revert buttons.
-            state = VelratoPermissionDiagnostics.EnforcementState(Nothing)
+            state = SilaPermissionDiagnostics.EnforcementState(Nothing)
         Catch
         End Try
         ' Enabling is offered only from Shadow and reverting only from Enforced.
@@ -329,7 +329,7 @@ Public Class FrmPermissionExplorer
         ' previous value, and the exception reaches the caller.
         Try
             Cursor = Cursors.WaitCursor
-            LastEquivalence = VelratoPermissionDiagnostics.BuildEquivalenceReport(Nothing)
+            LastEquivalence = SilaPermissionDiagnostics.BuildEquivalenceReport(Nothing)
         Finally
             Cursor = Cursors.Default
         End Try
@@ -391,7 +391,7 @@ Public Class FrmPermissionExplorer
             Return
         End If
 
-        Dim result = VelratoPermissionDiagnostics.SetEnforcement(True, VelratoWorkspaceAuthorizationService.CurrentUserNumber(), Nothing)
+        Dim result = SilaPermissionDiagnostics.SetEnforcement(True, VelratoWorkspaceAuthorizationService.CurrentUserNumber(), Nothing)
         ShowEnforcementResult(result, "فُعّل نظام الصلاحيات الجديد. يطبق على المستخدمين عند دخولهم التالي.")
     End Sub
 
@@ -402,7 +402,7 @@ Public Class FrmPermissionExplorer
             Return
         End If
 
-        Dim result = VelratoPermissionDiagnostics.SetEnforcement(False, VelratoWorkspaceAuthorizationService.CurrentUserNumber(), Nothing)
+        Dim result = SilaPermissionDiagnostics.SetEnforcement(False, VelratoWorkspaceAuthorizationService.CurrentUserNumber(), Nothing)
         ShowEnforcementResult(result, "عادت مجموعة الصلاحيات الحالية لتحكم. يطبق على المستخدمين عند دخولهم التالي.")
     End Sub
 
@@ -436,7 +436,7 @@ Public Class FrmPermissionExplorer
         ' Each difference is written independently. A non-empty result is an error text, and one
         ' failure does not stop the rest.
         For Each item In selected
-            Dim result = VelratoPermissionDiagnostics.ReconcileLegacyFromNew(item.TargetID, item.PermissionKey,
+            Dim result = SilaPermissionDiagnostics.ReconcileLegacyFromNew(item.TargetID, item.PermissionKey,
                                                                           VelratoWorkspaceAuthorizationService.CurrentUserNumber(), Nothing)
             If result <> String.Empty Then failures.Add(item.TargetName & " - " & item.FullCaption & ": " & result)
         Next

@@ -43,16 +43,16 @@ Public Class FrmPermissionTemplatePreview
         Dim resource = Convert.ToString(row("Resource"))
         ' The focused row's resource must belong to a granted catalog key and must have at least
         ' one document type. Otherwise there is nothing to choose.
-        If Not Plan.GrantedKeys.Any(Function(key) SilaPermissionCatalog.Find(key) IsNot Nothing AndAlso String.Equals(SilaPermissionCatalog.Find(key).ResourceKey, resource, StringComparison.OrdinalIgnoreCase)) OrElse SilaPermissionBookSelection.DocumentTypes(resource).Length = 0 Then Return
+        If Not Plan.GrantedKeys.Any(Function(key) SilaPermissionCatalog.Find(key) IsNot Nothing AndAlso String.Equals(SilaPermissionCatalog.Find(key).ResourceKey, resource, StringComparison.OrdinalIgnoreCase)) OrElse VelratoPermissionBookSelection.DocumentTypes(resource).Length = 0 Then Return
         Using dialog As New FrmPermissionBooks(SelectedBooks, resource, Convert.ToString(row("Function")))
             ' Only the local copy changes. Cancelling the books dialog leaves it as it was.
-            If dialog.ShowDialog(Me) = DialogResult.OK Then SilaPermissionBookSelection.ApplyDraft(SelectedBooks, resource, dialog.Selection)
+            If dialog.ShowDialog(Me) = DialogResult.OK Then VelratoPermissionBookSelection.ApplyDraft(SelectedBooks, resource, dialog.Selection)
         End Using
     End Sub
     Private Sub FrmPermissionTemplatePreview_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         ' Only a plain Escape is handled, and only when SilaEscClose allows it. Handled stops the
         ' key from being processed further.
-        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             DialogResult = DialogResult.Cancel
             Close()

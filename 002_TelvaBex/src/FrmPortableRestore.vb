@@ -19,7 +19,7 @@ Partial Public Class FrmPortableRestore
         connection = connectionString
         registry = registryDatabase
         currentUserAuthorization = userAuthorization
-        currentDatabase = SilaPortableRestoreService.CurrentDatabase(connection, registry)
+        currentDatabase = VelratoPortableRestoreService.CurrentDatabase(connection, registry)
         ' With a user authorization this always starts false, so that user must type their own
         ' password even when an administrator password was passed in.
         administrationVerified = currentUserAuthorization Is Nothing AndAlso
@@ -77,7 +77,7 @@ Partial Public Class FrmPortableRestore
                 Return False
             End If
         Catch ex As Exception
-            ShowStatus("لم تبدأ الاستعادة: " & SilaPortableRestoreService.FriendlyError(ex), True)
+            ShowStatus("لم تبدأ الاستعادة: " & VelratoPortableRestoreService.FriendlyError(ex), True)
             password.Text = ""
             Return False
         End Try
@@ -138,12 +138,12 @@ Partial Public Class FrmPortableRestore
         ' actually staged.
         Dim stagedFile As String = Nothing
         Try
-            Dim backup As SilaBackupPreview
+            Dim backup As VelratoBackupPreview
             Dim message As String
             AssertCurrentActivity()
             ShowStatus("جارٍ فحص النسخة…", False)
-            stagedFile = Await Task.Run(Function() SilaPortableRestoreService.StageLocalBackup(connection, selectedFile))
-            backup = Await Task.Run(Function() SilaPortableRestoreService.Preview(connection, stagedFile))
+            stagedFile = Await Task.Run(Function() VelratoPortableRestoreService.StageLocalBackup(connection, selectedFile))
+            backup = Await Task.Run(Function() VelratoPortableRestoreService.Preview(connection, stagedFile))
             message = target.Text & vbCrLf & "استعادة النسخة بتاريخ " & backup.Finished.ToString("yyyy-MM-dd HH:mm") &
                 "؟" & vbCrLf & "ستُستبدل بيانات النشاط الحالي. ستُؤخذ نسخة أمان قبل الاستبدال."
             If XtraMessageBox.Show(Me, message, "تأكيد الاستعادة", MessageBoxButtons.YesNo,
@@ -156,23 +156,23 @@ Partial Public Class FrmPortableRestore
             AssertCurrentActivity()
             ShowStatus("جارٍ استعادة بيانات النشاط الحالي…", False)
             If currentUserAuthorization Is Nothing Then
-                Await Task.Run(Sub() SilaPortableRestoreService.RestoreCurrent(connection, stagedFile, registry))
+                Await Task.Run(Sub() VelratoPortableRestoreService.RestoreCurrent(connection, stagedFile, registry))
             Else
-                Await Task.Run(Sub() SilaPortableRestoreService.RestoreCurrent(connection, stagedFile, registry, currentUserAuthorization))
+                Await Task.Run(Sub() VelratoPortableRestoreService.RestoreCurrent(connection, stagedFile, registry, currentUserAuthorization))
             End If
             ' This is set only after the restore returns, and it is what makes the Finally block
             ' close the dialog with OK.
             RestoredDatabaseName = currentDatabase
-        Catch ex As SilaNewerBackupException
+        Catch ex As VelratoNewerBackupException
             ShowStatus("لم تبدأ الاستعادة؛ بيانات النشاط كما هي.", True)
             XtraMessageBox.Show(Me, ex.Message, "النسخة من إصدار SQL Server أحدث",
                 MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Catch ex As Exception
-            ShowStatus("لم تكتمل الاستعادة: " & SilaPortableRestoreService.FriendlyError(ex), True)
+            ShowStatus("لم تكتمل الاستعادة: " & VelratoPortableRestoreService.FriendlyError(ex), True)
         Finally
             If stagedFile IsNot Nothing Then
                 Try
-                    SilaPortableRestoreService.DeleteStagedBackup(stagedFile)
+                    VelratoPortableRestoreService.DeleteStagedBackup(stagedFile)
                 Catch
                     Trace.WriteLine("Restore staging cleanup pending.")
                 End Try

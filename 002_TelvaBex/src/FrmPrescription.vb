@@ -300,7 +300,7 @@ Public Class FrmPrescription
             End Using
         Catch ex As Exception
             list.Rows.Clear()
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmPrescription.LoadEncounterPrescriptionList", "تعذر تحميل قائمة الوصفات: " & ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmPrescription.LoadEncounterPrescriptionList", "تعذر تحميل قائمة الوصفات: " & ex.Message)
         End Try
         Return list
     End Function
@@ -563,7 +563,7 @@ Public Class FrmPrescription
                     If text <> "" AndAlso Not DurationCombo.Items.Contains(text) Then DurationCombo.Items.Add(text)
                 Next
             Catch ex As Exception
-                StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmPrescription.LoadLookups", "تعذر تحميل قوائم التكرار والمدة: " & ex.Message)
+                StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmPrescription.LoadLookups", "تعذر تحميل قوائم التكرار والمدة: " & ex.Message)
             End Try
         Else
             FillCombo(FrequencyCombo, "SELECT DISTINCT TOP(300) LTRIM(RTRIM(CONVERT(nvarchar(200),Frquency))) AS V FROM dbo.TblPresFrquency WHERE Frquency IS NOT NULL ORDER BY V")
@@ -659,13 +659,13 @@ Public Class FrmPrescription
 
                 Dim Report As New Rpt_prescription_A5
 
-                SilaReportBranding.ApplyFooter(Report)
+                VelratoReportBranding.ApplyFooter(Report)
                 Report.DataSource = prescription_datalist
                 Report.PrinterName = DefaultPrinter
 
                 Dim age_query = "SELECT BirthDate FROM TblSick WHERE ISNULL(Del,0)<>1 AND SickNo=" & OBJ.ToDec(prescription_datalist.Rows(0)("SickNo"))
                 Dim AgeMonths = OBJ.GetValue("SELECT AgeMonths FROM TblSick WHERE ISNULL(Del,0)<>1 AND SickNo=" & OBJ.ToDec(prescription_datalist.Rows(0)("SickNo")), "AgeMonths")
-                Report.Parameters("age").Value = SilaPatientAge.PrintParameter(CDate(OBJ.GetValue(age_query, "BirthDate")), AgeMonths, Now.Date)
+                Report.Parameters("age").Value = VelratoPatientAge.PrintParameter(CDate(OBJ.GetValue(age_query, "BirthDate")), AgeMonths, Now.Date)
 
                 Dim prescription As String = "Rx:" & vbNewLine
 
@@ -1089,25 +1089,25 @@ Public Class FrmPrescription
 
     Private Sub SetupQuickMedicineLine()
         ' Type-ahead lookup over the medicine catalogue; Enter adds the matched medicine.
-        SilaQuickEntry.ConfigureSuggestLookup(QuickMedicineLookup,
+        VelratoQuickEntry.ConfigureSuggestLookup(QuickMedicineLookup,
             "اكتب جزءًا من اسم الدواء (عربي أو إنجليزي) أو كوده...",
             New LookUpColumnInfo("DisplayName", "الدواء", 320),
             New LookUpColumnInfo("OtherName", "الاسم الآخر", 200),
             New LookUpColumnInfo("ItemCode", "الكود", 80))
         AddHandler QuickMedicineWindow.Click, Sub() OpenMedicinesWindow()
         ' Enter adds the matched medicine; otherwise the medicines window opens.
-        SilaQuickEntry.AttachEnter(QuickMedicineLookup,
+        VelratoQuickEntry.AttachEnter(QuickMedicineLookup,
                   AddressOf AddQuickMedicineFromEditor,
                   AddressOf OpenMedicinesWindow,
                   AddressOf OpenMedicinesWindow)
 
         ' Dose, route, frequency and duration cells open their pickers automatically.
-        SilaQuickEntry.AttachAutoPopup(GridView1, G_Dose, G_Route, G_Frquency, G_Duration)
+        VelratoQuickEntry.AttachAutoPopup(GridView1, G_Dose, G_Route, G_Frquency, G_Duration)
         ' Empty grid: Enter in the grid opens the medicines window.
-        SilaQuickEntry.AttachEmptyEnterOpensSearch(GridControl1, GridView1, G_MedicationName, AddressOf OpenMedicinesWindow)
+        VelratoQuickEntry.AttachEmptyEnterOpensSearch(GridControl1, GridView1, G_MedicationName, AddressOf OpenMedicinesWindow)
 
         ' Enter on the last column: on the last line opens the medicines window, otherwise returns to the quick entry.
-        SilaQuickEntry.AttachLastColumnEnterReturnsToEntry(GridControl1, GridView1, Sub()
+        VelratoQuickEntry.AttachLastColumnEnterReturnsToEntry(GridControl1, GridView1, Sub()
                                                                                         If GridView1.FocusedRowHandle = GridView1.RowCount - 1 Then
                                                                                             OpenMedicinesWindow()
                                                                                         ElseIf QuickMedicinePanel.Visible AndAlso QuickMedicinePanel.Enabled Then

@@ -166,7 +166,7 @@ Public Class FrmPrice
             BtnNew_Click(Nothing, Nothing)
         ElseIf e.KeyCode = Keys.F2 Then
             BtnPrint_Click(Nothing, Nothing)
-        ElseIf e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        ElseIf e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True : Me.Close()
         End If
     End Sub

@@ -96,8 +96,8 @@ Partial Public Class FrmPriceExam
     End Sub
 
     Private Sub com_tamen_name_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles com_tamen_name.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ' The clear button is handled as a Delete key press. It is marked here so the Click
             ' event that follows is ignored instead of reopening the search.
             com_tamen_name_KeyDown(sender, New KeyEventArgs(Keys.Delete))
@@ -123,7 +123,7 @@ Partial Public Class FrmPriceExam
     End Sub
     Private Sub com_tamen_name_Click(sender As Object, e As EventArgs) Handles com_tamen_name.Click
         ' Swallows the Click raised by the clear button, which was already handled in ButtonClick.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If com_tamen_name.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then com_tamen_name_ButtonClick(Nothing, Nothing)
     End Sub
     Private Sub com_tamen_name_TextChanged(sender As Object, e As EventArgs) Handles com_tamen_name.TextChanged
@@ -134,8 +134,8 @@ Partial Public Class FrmPriceExam
     End Sub
 
     Private Sub com_name_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles ComName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             com_name_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -160,7 +160,7 @@ Partial Public Class FrmPriceExam
         End If
     End Sub
     Private Sub com_name_Click(sender As Object, e As EventArgs) Handles ComName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If ComName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then com_name_ButtonClick(Nothing, Nothing)
     End Sub
     Private Sub com_no_TextChanged(sender As Object, e As EventArgs) Handles ComNo.TextChanged
@@ -169,8 +169,8 @@ Partial Public Class FrmPriceExam
     End Sub
 
     Private Sub price_exam_name_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles PriceExamName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             price_exam_name_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -241,7 +241,7 @@ Partial Public Class FrmPriceExam
         End If
     End Sub
     Private Sub price_exam_name_Click(sender As Object, e As EventArgs) Handles PriceExamName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If PriceExamName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then price_exam_name_ButtonClick(Nothing, Nothing)
     End Sub
 

@@ -54,7 +54,7 @@ Public Class FrmProject
     End Sub
 
     Private Function Cs() As String
-        Return SilaFinancialStatementsSchemaService.ResolveConnectionString(ConnectionString)
+        Return VelratoFinancialStatementsSchemaService.ResolveConnectionString(ConnectionString)
     End Function
 
     Private Shared Function CanOpen() As Boolean
@@ -97,7 +97,7 @@ Public Class FrmProject
         End If
 
         ' اختيار مركز التكلفة يتطلب ترخيص مراكز التكلفة
-        If Not SilaModuleAccessService.ScopeAvailable("CostCenters") Then
+        If Not VelratoModuleAccessService.ScopeAvailable("CostCenters") Then
             TreeCostName.Enabled = False
             TreeCostName.ToolTip = "يتطلب ترخيص مراكز التكلفة."
         End If
@@ -114,7 +114,7 @@ Public Class FrmProject
     Private Sub ApplyBranchRow()
         Dim shown As Boolean
         Try
-            shown = SilaBranchSettings.IsEnabled() AndAlso SilaBranchService.SchemaReady(Cs())
+            shown = VelratoBranchSettings.IsEnabled() AndAlso VelratoBranchService.SchemaReady(Cs())
         Catch
             shown = False
         End Try
@@ -353,7 +353,7 @@ Public Class FrmProject
             End If
             StatusLabel.Text = message
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerMessage(ex.Message,
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message,
                 "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmSilaErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
@@ -388,7 +388,7 @@ Public Class FrmProject
             NewProject()
             StatusLabel.Text = "حُذف المشروع «" & projectNameTrim & "»."
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerMessage(ex.Message,
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message,
                 "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmSilaErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
@@ -407,7 +407,7 @@ Public Class FrmProject
             ReloadProjects(selectedAt)
             StatusLabel.Text = "حُدِّثت قائمة المشاريع."
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmProject.RefreshProjects", ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmProject.RefreshProjects", ex.Message)
         End Try
     End Sub
 
@@ -420,7 +420,7 @@ Public Class FrmProject
                     "كشف المشروع [ " & ProjectName.Text.Trim() & " ] عند الساعة: " & Now & " ")
                 StatusLabel.Text = "طُبع كشف المشروع «" & ProjectName.Text.Trim() & "». لطباعة السجل كله اختر «جديد» ثم طباعة."
             Catch ex As Exception
-                StatusLabel.Text = SilaFailureDiagnostics.CustomerMessage(ex.Message,
+                StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message,
                     "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
                 FrmSilaErrorDetails.ShowFailureWithSeverity(
                     "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
@@ -441,7 +441,7 @@ Public Class FrmProject
             printableComponentLink1.Component = Grid
             SilaGridPrint.PrepareRightToLeft(printableComponentLink1)
             printableComponentLink1.RightToLeftLayout = True
-            SilaReportFrame.Apply(printableComponentLink1, BuildPrintFrame())
+            VelratoReportFrame.Apply(printableComponentLink1, BuildPrintFrame())
             printingSystem.ExportOptions.PrintPreview.DefaultFileName = "المشاريع"
             printableComponentLink1.CreateDocument()
 
@@ -454,7 +454,7 @@ Public Class FrmProject
             TelvaBexModule.SetUserHistory(0L, 0L, "طباعة المشاريع",
                 "طباعة سجل المشاريع عند الساعة: " & Now & " ")
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerMessage(ex.Message,
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message,
                 "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmSilaErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
@@ -519,7 +519,7 @@ Public Class FrmProject
 
         Dim branchOn As Boolean
         Try
-            branchOn = SilaBranchSettings.IsEnabled() AndAlso SilaBranchService.SchemaReady(Cs())
+            branchOn = VelratoBranchSettings.IsEnabled() AndAlso VelratoBranchService.SchemaReady(Cs())
         Catch
             branchOn = False
         End Try
@@ -769,7 +769,7 @@ Public Class FrmProject
         Catch ex As Exception
             itemsProjectId = 0
             ItemsGrid.DataSource = Nothing
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmProject.LoadItems", ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmProject.LoadItems", ex.Message)
         End Try
     End Sub
 
@@ -884,7 +884,7 @@ Public Class FrmProject
             UpdateItemsTotals()
             StatusLabel.Text = "حُذف البند «" & itemName & "»."
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerMessage(ex.Message,
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message,
                 "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmSilaErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
@@ -943,7 +943,7 @@ Public Class FrmProject
                 "إعادة تنبيهات " & count & " بند للمشروع [ " & ProjectName.Text.Trim() & " ] عند الساعة: " & Now & " ")
             StatusLabel.Text = "أُعيدت تنبيهات " & count.ToString(Globalization.CultureInfo.InvariantCulture) & " بند: يظهر التنبيه من جديد عند كل عتبة (25، 50، 75، التجاوز)."
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerMessage(ex.Message,
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message,
                 "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmSilaErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
@@ -966,15 +966,15 @@ Public Class FrmProject
             .ConnectionString = ConnectionString,
             .InitialProjectID = selectedId,
             .InitialProjectName = ProjectName.Text.Trim()}
-        SilaFormPlacement.CenterOnOwner(variance, Me, False)
+        VelratoFormPlacement.CenterOnOwner(variance, Me, False)
         variance.Show(Me)
     End Sub
 
 #End Region
 
     Private Sub CustomerButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles CustomerName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ClearPicker(CustomerName, CustomerTreeID)
             Return
         End If
@@ -982,7 +982,7 @@ Public Class FrmProject
     End Sub
 
     Private Sub CustomerClick(sender As Object, e As EventArgs) Handles CustomerName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
         PickCustomer()
     End Sub
 
@@ -1008,8 +1008,8 @@ Public Class FrmProject
     End Sub
 
     Private Sub TreeCostButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles TreeCostName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ClearPicker(TreeCostName, DefaultTreeCostID)
             Return
         End If
@@ -1017,7 +1017,7 @@ Public Class FrmProject
     End Sub
 
     Private Sub TreeCostClick(sender As Object, e As EventArgs) Handles TreeCostName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
         PickTreeCost()
     End Sub
 
@@ -1038,8 +1038,8 @@ Public Class FrmProject
     End Sub
 
     Private Sub BranchButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles BranchName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ClearPicker(BranchName, BranchID)
             Return
         End If
@@ -1047,7 +1047,7 @@ Public Class FrmProject
     End Sub
 
     Private Sub BranchClick(sender As Object, e As EventArgs) Handles BranchName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
         PickBranch()
     End Sub
 

@@ -24,7 +24,7 @@ Partial Public Class FrmProjectAllocation
         DocumentKind.SelectedIndex = 0
 
         Try
-            If Not VelratoProjectService.SchemaReady(Cs()) Then
+            If Not SilaProjectService.SchemaReady(Cs()) Then
                 Throw New InvalidOperationException("يلزم تطبيق تحديث قاعدة الشركة لإتاحة المشاريع.")
             End If
             If Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarProjectAllocation", False) Then
@@ -39,12 +39,12 @@ Partial Public Class FrmProjectAllocation
         End Try
 
         ' Cost-centre row filter.
-        VelratoReportDimensions.WireCostCenterFilter(TreeCostID, TreeCostName, TreeCostNameLabel)
+        SilaReportDimensions.WireCostCenterFilter(TreeCostID, TreeCostName, TreeCostNameLabel)
         ' ColumnByName returns Nothing when the column is missing, so the dimension setup is
         ' skipped instead of failing.
         Dim costColumn As GridColumn = View.Columns.ColumnByName("colTreeCostName")
         If costColumn IsNot Nothing Then
-            VelratoReportDimensions.ApplyDimensionColumns(View, New GridColumn() {costColumn})
+            SilaReportDimensions.ApplyDimensionColumns(View, New GridColumn() {costColumn})
         End If
     End Sub
 
@@ -55,7 +55,7 @@ Partial Public Class FrmProjectAllocation
     Private Function CurrentFilter() As VelratoProjectAllocationFilter
         Dim filter As New VelratoProjectAllocationFilter() With {
             .Kind = Math.Max(0, DocumentKind.SelectedIndex),
-            .TreeCostID = VelratoDimensionTags.ToId(TreeCostID.Text)
+            .TreeCostID = SilaDimensionTags.ToId(TreeCostID.Text)
         }
         ' EditValue is Nothing when the date is cleared. Only a real Date is taken, and a missing
         ' bound leaves that side of the period open.
@@ -69,8 +69,8 @@ Partial Public Class FrmProjectAllocation
             ' A project filter of 0 selects untagged documents. A chosen project is applied only
             ' when its id is positive, so an empty or zero id leaves ProjectFilter unset.
             filter.ProjectFilter = 0
-        ElseIf VelratoDimensionTags.ToId(FilterProjectID.Text) > 0 Then
-            filter.ProjectFilter = VelratoDimensionTags.ToId(FilterProjectID.Text)
+        ElseIf SilaDimensionTags.ToId(FilterProjectID.Text) > 0 Then
+            filter.ProjectFilter = SilaDimensionTags.ToId(FilterProjectID.Text)
         End If
         Return filter
     End Function
@@ -84,7 +84,7 @@ Partial Public Class FrmProjectAllocation
                 Throw New ArgumentException("تاريخ النهاية قبل تاريخ البداية.")
             End If
 
-            Dim documents As DataTable = VelratoProjectAllocationService.ReadDocuments(Cs(), filter)
+            Dim documents As DataTable = SilaProjectAllocationService.ReadDocuments(Cs(), filter)
             Grid.DataSource = documents
             ' Selection is cleared after rebinding, so no stale selection survives a new search
             ' and the count label starts at zero.
@@ -138,7 +138,7 @@ Partial Public Class FrmProjectAllocation
     End Sub
 
     Private Sub AssignClick(sender As Object, e As EventArgs) Handles BtnAssign.Click
-        Dim projectId As Long = VelratoDimensionTags.ToId(TargetProjectID.Text)
+        Dim projectId As Long = SilaDimensionTags.ToId(TargetProjectID.Text)
         ' An id of 0 means "remove the project", so assigning requires a real project. Without
         ' this check it would silently clear tags.
         If projectId = 0 Then
@@ -173,7 +173,7 @@ Partial Public Class FrmProjectAllocation
             End If
 
             ' The project item id is passed only when assigning. Removal sends 0 for both ids.
-            Dim updated As Integer = VelratoProjectAllocationService.Assign(Cs(), items, projectId, If(projectId > 0, VelratoDimensionTags.ToId(TargetProjectItemID.Text), 0))
+            Dim updated As Integer = SilaProjectAllocationService.Assign(Cs(), items, projectId, If(projectId > 0, SilaDimensionTags.ToId(TargetProjectItemID.Text), 0))
             Dim action As String = If(projectId > 0, "تخصيص المشروع [ " & TargetProjectName.Text.Trim() & " ]", "إزالة المشروع")
             ' History is written only after Assign returns. It records the count the service
             ' reports as updated, which may differ from the number of selected rows.
@@ -203,7 +203,7 @@ Partial Public Class FrmProjectAllocation
             printingSystem.Links.Add(link)
             link.Component = Grid
 
-            VelratoGridPrint.PrepareRightToLeft(link)
+            SilaGridPrint.PrepareRightToLeft(link)
             link.RightToLeftLayout = True
             VelratoReportFrame.Apply(link, BuildPrintFrame())
 
@@ -268,18 +268,18 @@ Partial Public Class FrmProjectAllocation
         ' consumed in ProjectPickerClick and does not reopen the picker.
         If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
             VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
-            VelratoDimensionUi.ClearProject(idHolder, edit, itemHolder)
+            SilaDimensionUi.ClearProject(idHolder, edit, itemHolder)
             Return
         End If
         If itemHolder IsNot Nothing Then
-            VelratoDimensionUi.PickProjectAndItem(idHolder, edit, itemHolder)
+            SilaDimensionUi.PickProjectAndItem(idHolder, edit, itemHolder)
         Else
-            VelratoDimensionUi.PickProject(idHolder, edit)
+            SilaDimensionUi.PickProject(idHolder, edit)
         End If
 
         ' Choosing a filter project unchecks "untagged only". Unchecking runs UntaggedChanged,
         ' which clears nothing when unchecked, so the two handlers do not loop.
-        If edit Is FilterProjectName AndAlso VelratoDimensionTags.ToId(FilterProjectID.Text) > 0 Then
+        If edit Is FilterProjectName AndAlso SilaDimensionTags.ToId(FilterProjectID.Text) > 0 Then
             UntaggedOnly.Checked = False
         End If
     End Sub
@@ -324,7 +324,7 @@ Partial Public Class FrmProjectAllocation
         ' Only checking the box clears the project. Unchecking leaves the project picker empty
         ' until a project is chosen again.
         If UntaggedOnly.Checked Then
-            VelratoDimensionUi.ClearProject(FilterProjectID, FilterProjectName, Nothing)
+            SilaDimensionUi.ClearProject(FilterProjectID, FilterProjectName, Nothing)
         End If
     End Sub
 

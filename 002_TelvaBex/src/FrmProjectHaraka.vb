@@ -117,24 +117,24 @@ Public Class FrmProjectHaraka
         Try
             ' The schema check comes before the permission check, so a company without the project
             ' tables gets the update message rather than a permission refusal.
-            If Not VelratoProjectService.SchemaReady(Cs()) Then
+            If Not SilaProjectService.SchemaReady(Cs()) Then
                 Throw New InvalidOperationException("يلزم تطبيق تحديث قاعدة الشركة لإتاحة المشاريع.")
             End If
             If Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarProjectHaraka") Then
                 Throw New UnauthorizedAccessException("عذرًا... ليس لديك صلاحية «حركة المشاريع».")
             End If
 
-            VelratoReportDimensions.ApplyCostCenterLayoutFilter(TreeCostID, TreeCostName, ReportLayoutTreeCostName)
+            SilaReportDimensions.ApplyCostCenterLayoutFilter(TreeCostID, TreeCostName, ReportLayoutTreeCostName)
             Dim costColumn = View.Columns.ColumnByName("colTreeCostName")
             If costColumn IsNot Nothing Then
-                VelratoReportDimensions.ApplyDimensionColumns(View, {costColumn}, Nothing, Nothing, Nothing)
+                SilaReportDimensions.ApplyDimensionColumns(View, {costColumn}, Nothing, Nothing, Nothing)
             End If
 
-            VelratoDimensionUi.ApplyBranchLayoutFilter(BranchID, BranchName, ReportLayoutBranchName)
-            VelratoDimensionUi.ResetReportBranch(BranchID, BranchName)
+            SilaDimensionUi.ApplyBranchLayoutFilter(BranchID, BranchName, ReportLayoutBranchName)
+            SilaDimensionUi.ResetReportBranch(BranchID, BranchName)
             ' The returned visibility drives both the item column and whether a preset item is
             ' applied.
-            Dim projectItemVisible = VelratoDimensionUi.ApplyProjectItemLayoutFilter(ProjectID, ProjectItemID, ProjectItemName, ReportLayoutProjectItemName)
+            Dim projectItemVisible = SilaDimensionUi.ApplyProjectItemLayoutFilter(ProjectID, ProjectItemID, ProjectItemName, ReportLayoutProjectItemName)
             Dim projectItemColumn = View.Columns.ColumnByName("colProjectItemName")
             If projectItemColumn IsNot Nothing Then projectItemColumn.Visible = projectItemVisible
 
@@ -202,7 +202,7 @@ Public Class FrmProjectHaraka
                 Throw New ArgumentException("تاريخ النهاية قبل تاريخ البداية.")
             End If
             Dim source = VelratoDocumentClassificationRuntime.DisplaySource(Cs())
-            Dim data = VelratoProjectStatementService.ReadMovement(source, VelratoDimensionTags.ToId(ProjectID.Text), PeriodFrom(), PeriodTo(), VelratoDimensionTags.ToId(TreeID.Text), VelratoDimensionTags.ToId(TreeCostID.Text), 20000, VelratoBranchScope.ReportFilter("n.BranchID", BranchID.Text), VelratoDimensionTags.ToId(ProjectItemID.Text))
+            Dim data = VelratoProjectStatementService.ReadMovement(source, SilaDimensionTags.ToId(ProjectID.Text), PeriodFrom(), PeriodTo(), SilaDimensionTags.ToId(TreeID.Text), SilaDimensionTags.ToId(TreeCostID.Text), 20000, VelratoBranchScope.ReportFilter("n.BranchID", BranchID.Text), SilaDimensionTags.ToId(ProjectItemID.Text))
             Grid.DataSource = data
             ' These totals come from every row returned, not from the grid view. The grid footer
             ' sums follow the find panel, but this status line does not.
@@ -224,7 +224,7 @@ Public Class FrmProjectHaraka
     End Sub
 
     Private Sub StatementClick(sender As Object, e As EventArgs) Handles BtnStatement.Click
-        Dim projectIdValue = VelratoDimensionTags.ToId(ProjectID.Text)
+        Dim projectIdValue = SilaDimensionTags.ToId(ProjectID.Text)
         ' An id of 0 means no project chosen. For example, after the clear button the statement is
         ' refused here before any data is read.
         If projectIdValue = 0 Then
@@ -236,7 +236,7 @@ Public Class FrmProjectHaraka
             Cursor = Cursors.WaitCursor
             ' Only the project and period reach the statement. Item, account, cost center and
             ' branch filters affect the list only.
-            VelratoProjectStatementPrinter.ShowPreview(Me, Cs(), projectIdValue, PeriodFrom(), PeriodTo())
+            SilaProjectStatementPrinter.ShowPreview(Me, Cs(), projectIdValue, PeriodFrom(), PeriodTo())
             SetUserHistory(0, 0, "طباعة كشف مشروع", "كشف المشروع [ " & ProjectName.Text.Trim() & " ] عند الساعة: " & Now & " ")
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
@@ -253,7 +253,7 @@ Public Class FrmProjectHaraka
             ps.Links.Add(pcl)
             pcl.Component = Grid
 
-            VelratoGridPrint.PrepareRightToLeft(pcl)
+            SilaGridPrint.PrepareRightToLeft(pcl)
             ' Set after PrepareRightToLeft.
             pcl.RightToLeftLayout = True
 
@@ -284,7 +284,7 @@ Public Class FrmProjectHaraka
         ' otherwise the current drawer values are captured.
         frame.AddFiltersExcept(If(_shell.AppliedFilterTitle, _shell.CaptureFilters()), "من تاريخ", "إلى تاريخ")
         frame.AddFilter("المشروع", ProjectName.Text)
-        frame.AddFilter("الفرع", VelratoDimensionUi.BranchTitleSuffix(BranchID, BranchName, "").Trim())
+        frame.AddFilter("الفرع", SilaDimensionUi.BranchTitleSuffix(BranchID, BranchName, "").Trim())
         ' Rows hidden by the find panel are described on the printout so it matches what the grid
         ' shows.
         frame.AddGridFilter(Grid)
@@ -296,9 +296,9 @@ Public Class FrmProjectHaraka
             ' Pressing the delete button also raises Click. The mark lets the Click handler skip,
             ' so clearing a filter does not reopen its picker.
             VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
-            VelratoDimensionUi.ClearProject(ProjectID, ProjectName, Nothing)
+            SilaDimensionUi.ClearProject(ProjectID, ProjectName, Nothing)
         Else
-            VelratoDimensionUi.PickProject(ProjectID, ProjectName)
+            SilaDimensionUi.PickProject(ProjectID, ProjectName)
         End If
     End Sub
 
@@ -318,12 +318,12 @@ Public Class FrmProjectHaraka
         End If
 
         ' Items belong to a project, so the item picker needs a project id first.
-        If VelratoDimensionTags.ToId(ProjectID.Text) = 0 Then
+        If SilaDimensionTags.ToId(ProjectID.Text) = 0 Then
             StatusLabel.Text = "اختر المشروع أولًا ثم بنده."
             ProjectName.Select()
             Return
         End If
-        VelratoDimensionUi.PickProjectItem(ProjectID, ProjectItemID, ProjectItemName)
+        SilaDimensionUi.PickProjectItem(ProjectID, ProjectItemID, ProjectItemName)
     End Sub
 
     Private Sub ProjectItemClick(sender As Object, e As EventArgs) Handles ProjectItemName.Click

@@ -95,7 +95,7 @@ Partial Public Class FrmProjectVariance
     ''' An empty ConnectionString is passed through to the resolver on every call.
     ''' </summary>
     Private Function Cs() As String
-        Return SilaFinancialStatementsSchemaService.ResolveConnectionString(ConnectionString)
+        Return VelratoFinancialStatementsSchemaService.ResolveConnectionString(ConnectionString)
     End Function
 
     Private Sub VarianceLoad(sender As Object, e As EventArgs) Handles Me.Load
@@ -200,16 +200,16 @@ Partial Public Class FrmProjectVariance
                 ' Overall consumption is shown only when the planned total is positive, which
                 ' avoids dividing by zero. Example: planned 2000, actual 1500 gives 1500 / 2000 ×
                 ' 100 = 75.0.
-                Dim pct = If(planned > 0, " (" & SilaProjectStatementService.Percent(Math.Round(actual / planned * 100D, 1, MidpointRounding.AwayFromZero)).Trim() & ")", "")
+                Dim pct = If(planned > 0, " (" & VelratoProjectStatementService.Percent(Math.Round(actual / planned * 100D, 1, MidpointRounding.AwayFromZero)).Trim() & ")", "")
                 StatusLabel.Text = "البنود: " & rows.Count.ToString(CultureInfo.InvariantCulture) &
-                                    " — المخطط " & SilaProjectStatementService.Amount(planned) & "، الفعلي " & SilaProjectStatementService.Amount(actual) & pct &
+                                    " — المخطط " & VelratoProjectStatementService.Amount(planned) & "، الفعلي " & VelratoProjectStatementService.Amount(actual) & pct &
                                     If(overCount > 0, " — بنود تجاوزت المخطط: " & overCount.ToString(CultureInfo.InvariantCulture), "") & "." & draftsNote
             End If
             ' Logged only after a search succeeds. Neither the early exit nor a failure records
             ' history.
             TelvaBexModule.SetUserHistory(0, 0, "عرض تقرير", "عرض [ " & Me.Text & " ] للمشروع [ " & ProjectName.Text.Trim() & " ] عند الساعة: " & Now & " ")
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmProjectVariance.SearchClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         Finally
             Cursor = Cursors.Default
@@ -255,19 +255,19 @@ Partial Public Class FrmProjectVariance
         ' colours.
         Select Case CType(Convert.ToInt32(val, CultureInfo.InvariantCulture), SilaProjectItemStatus)
             Case SilaProjectItemStatus.Half
-                tone = SilaWorkspaceThemeHelper.WarningColor : intensity = 0.12F
+                tone = VelratoWorkspaceThemeHelper.WarningColor : intensity = 0.12F
             Case SilaProjectItemStatus.ThreeQuarters
-                tone = SilaWorkspaceThemeHelper.WarningColor : intensity = 0.28F
+                tone = VelratoWorkspaceThemeHelper.WarningColor : intensity = 0.28F
             Case SilaProjectItemStatus.Over
-                tone = SilaWorkspaceThemeHelper.DangerColor : intensity = 0.3F
+                tone = VelratoWorkspaceThemeHelper.DangerColor : intensity = 0.3F
             Case Else
                 Exit Sub
         End Select
         ' The tone is blended into the window colour and the text colour is then picked against
         ' the result, so text stays readable in any theme.
-        Dim tint = SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor, tone, intensity)
+        Dim tint = VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, tone, intensity)
         e.Appearance.BackColor = tint
-        e.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetTextColor(tint)
+        e.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetTextColor(tint)
     End Sub
 
     Private Sub ItemMovementClick(sender As Object, e As EventArgs) Handles BtnItemMovement.Click
@@ -293,7 +293,7 @@ Partial Public Class FrmProjectVariance
         frm.InitialProjectItemName = If(itemId > 0, itemName, "")
         frm.InitialPeriodFrom = PeriodFrom()
         frm.InitialPeriodTo = PeriodTo()
-        SilaFormPlacement.CenterOnOwner(frm, Me, False)
+        VelratoFormPlacement.CenterOnOwner(frm, Me, False)
         frm.Show(Me)
     End Sub
 
@@ -308,7 +308,7 @@ Partial Public Class FrmProjectVariance
             printableComponentLink1.RightToLeftLayout = True
             printingSystem1.ExportOptions.PrintPreview.DefaultFileName = "انحرافات المشاريع"
             SilaGridPrint.PrepareRightToLeft(printableComponentLink1)
-            SilaReportFrame.Apply(printableComponentLink1, BuildPrintFrame())
+            VelratoReportFrame.Apply(printableComponentLink1, BuildPrintFrame())
             printableComponentLink1.CreateDocument()
             ' The viewer form is disposed as soon as the modal preview closes.
             Using printReport As New FrmReport
@@ -319,7 +319,7 @@ Partial Public Class FrmProjectVariance
             End Using
             TelvaBexModule.SetUserHistory(0, 0, "طباعة تقرير", "طباعة [ " & Me.Text & " ] للمشروع [ " & ProjectName.Text.Trim() & " ] عند الساعة: " & Now & " ")
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmProjectVariance.PrintClick", ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmProjectVariance.PrintClick", ex.Message)
         End Try
     End Sub
 
@@ -346,8 +346,8 @@ Partial Public Class FrmProjectVariance
     Private Sub ProjectButton(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles ProjectName.ButtonClick
         ' The delete button clears the project. MarkDeleteButtonClick flags it so the Click event
         ' that follows is swallowed and does not open the picker.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             SilaDimensionUi.ClearProject(ProjectID, ProjectName, Nothing)
             Exit Sub
         End If
@@ -358,7 +358,7 @@ Partial Public Class FrmProjectVariance
     Private Sub ProjectClick(sender As Object, e As EventArgs) Handles ProjectName.Click
         ' Swallows the Click raised by the same press as the delete button, so clearing a project
         ' never reopens the picker.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Exit Sub
         End If
 

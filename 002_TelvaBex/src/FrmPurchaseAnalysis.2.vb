@@ -32,7 +32,7 @@ Partial Public Class FrmPurchaseAnalysis
     End Sub
 
     Private Function Cs() As String
-        Return SilaFinancialStatementsSchemaService.ResolveConnectionString(ConnectionString)
+        Return VelratoFinancialStatementsSchemaService.ResolveConnectionString(ConnectionString)
     End Function
 
     Private Shared Sub WriteHistory(ByVal action As String, ByVal details As String)
@@ -99,7 +99,7 @@ Partial Public Class FrmPurchaseAnalysis
             .ProjectID = SilaDimensionTags.ToId(ProjectID.Text),
             .IncludeReturns = IncludeReturns.Checked,
             .UserNo = CLng(TelvaBexModule.OBJ.ToDec(TelvaBexModule.User, Nothing)),
-            .SheetCondition = SilaBranchScope.SheetCondition("BranchID")
+            .SheetCondition = VelratoBranchScope.SheetCondition("BranchID")
         }
     End Function
 
@@ -128,11 +128,11 @@ Partial Public Class FrmPurchaseAnalysis
 
         ' A positive change (higher than the comparison) gets the warning colour and a negative
         ' one the success colour. Zero was already skipped, so it stays unstyled.
-        Dim bandColor As Color = If(amount > 0D, SilaWorkspaceThemeHelper.WarningColor, SilaWorkspaceThemeHelper.SuccessColor)
-        Dim bandFill = SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor, bandColor, 0.2F)
+        Dim bandColor As Color = If(amount > 0D, VelratoWorkspaceThemeHelper.WarningColor, VelratoWorkspaceThemeHelper.SuccessColor)
+        Dim bandFill = VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, bandColor, 0.2F)
         e.Appearance.BackColor = bandFill
         ' The text colour is derived from the blended fill so it stays readable on either band.
-        e.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetTextColor(bandFill)
+        e.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetTextColor(bandFill)
     End Sub
 
     Private Sub ExcelClick(ByVal sender As Object, ByVal e As EventArgs) Handles BtnExcel.Click
@@ -164,7 +164,7 @@ Partial Public Class FrmPurchaseAnalysis
             printingSystem.ExportOptions.PrintPreview.DefaultFileName = "تحليل المشتريات"
 
             SilaGridPrint.PrepareRightToLeft(printableComponentLink)
-            SilaReportFrame.Apply(printableComponentLink, BuildPrintFrame())
+            VelratoReportFrame.Apply(printableComponentLink, BuildPrintFrame())
 
             ' The document is built before it is handed to the viewer.
             printableComponentLink.CreateDocument()
@@ -179,7 +179,7 @@ Partial Public Class FrmPurchaseAnalysis
             ' The print is logged only after the preview closes without an exception.
             TelvaBexModule.SetUserHistory(0, 0, "طباعة تقرير", "طباعة [ " & Me.Text & " ] عند الساعة: " & Now & " ")
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmPurchaseAnalysis.PrintClick", ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmPurchaseAnalysis.PrintClick", ex.Message)
         End Try
     End Sub
 
@@ -188,7 +188,7 @@ Partial Public Class FrmPurchaseAnalysis
         EnsureReportShell()
         ' The title follows _shownDimension, not the editor's current selection.
         Dim frame As New VelratoReportFrameInfo With {
-            .Title = "تحليل المشتريات حسب " & SilaPurchaseAnalysisService.DimensionCaption(_shownDimension),
+            .Title = "تحليل المشتريات حسب " & VelratoPurchaseAnalysisService.DimensionCaption(_shownDimension),
             .BranchId = BranchID.Text,
             .PrintedBy = Convert.ToString(TelvaBexModule.UserCaption),
             .PrintedAt = Now
@@ -269,11 +269,11 @@ Partial Public Class FrmPurchaseAnalysis
             SilaDimensionUi.ApplyProjectLayoutFilter(ProjectID, ProjectName, ReportLayoutProjectName)
 
             ' The grid is bound to an empty result before the slow category load starts.
-            Grid.DataSource = SilaPurchaseAnalysisService.EmptyResult()
+            Grid.DataSource = VelratoPurchaseAnalysisService.EmptyResult()
             ' The connection string is resolved on the UI thread, so the background task never
             ' reads form state.
             Dim resolvedConnection = Cs()
-            Dim categories = Await Task.Run(Function() SilaPurchaseAnalysisService.LoadCategories(resolvedConnection))
+            Dim categories = Await Task.Run(Function() VelratoPurchaseAnalysisService.LoadCategories(resolvedConnection))
             ' The form can be closed while categories load in the background, so nothing here may
             ' touch its controls once it is disposed.
             If IsDisposed Then Return

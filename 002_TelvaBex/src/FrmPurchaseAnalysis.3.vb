@@ -46,9 +46,9 @@ Partial Public Class FrmPurchaseAnalysis
             _shell.CommitApplied(BeforeApply)
             Dim NetTotal As Decimal = 0D, RetTotal As Decimal = 0D, Invoices As Integer = 0
             For Each Row As DataRow In Data.Rows
-                NetTotal += VelratoOrderWorkflowSql.ToDec(Row("Value"))
-                RetTotal += VelratoOrderWorkflowSql.ToDec(Row("ReturnsValue"))
-                Invoices += VelratoOrderWorkflowSql.ToInt(Row("InvoiceCount"))
+                NetTotal += SilaOrderWorkflowSql.ToDec(Row("Value"))
+                RetTotal += SilaOrderWorkflowSql.ToDec(Row("ReturnsValue"))
+                Invoices += SilaOrderWorkflowSql.ToInt(Row("InvoiceCount"))
             Next
             StatusLabel.Text =
                 CStr(If(Data.Rows.Count = 0, "لا مشتريات معتمدة في هذا النطاق.",
@@ -101,7 +101,7 @@ Partial Public Class FrmPurchaseAnalysis
             Table = Await Task.Run(Function()
                                        Using Cn As New System.Data.SqlClient.SqlConnection(Cs)
                                            Cn.Open()
-                                           Return VelratoRfqService.SupplierCandidates(Cn, Nothing)
+                                           Return SilaRfqService.SupplierCandidates(Cn, Nothing)
                                        End Using
                                    End Function)
         Catch Ex As Exception

@@ -18,7 +18,7 @@ Public Class FrmPurchaseVarianceAccept
     ''' <summary>السبب الذي كتبه المستخدم بعد تهذيبه من مسافات الحافات.</summary>
     Public ReadOnly Property Reason() As String
         Get
-            Return SilaPurchaseMatchService.CleanReason(ReasonEditor.Text)
+            Return VelratoPurchaseMatchService.CleanReason(ReasonEditor.Text)
         End Get
     End Property
 
@@ -128,8 +128,8 @@ Public Class FrmPurchaseVarianceAccept
         Dim priceColumns = e.Column Is colInvoicePrice OrElse e.Column Is colPricePercent
         Dim qtyColumns = e.Column Is colInvoicedQty OrElse e.Column Is colQtyPercent
         If (priceColumns AndAlso CBool(row("PriceAbove"))) OrElse (qtyColumns AndAlso CBool(row("QtyAbove"))) Then
-            e.Appearance.BackColor = SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor, SilaWorkspaceThemeHelper.DangerColor, 0.28F)
-            e.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetTextColor(e.Appearance.BackColor)
+            e.Appearance.BackColor = VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, VelratoWorkspaceThemeHelper.DangerColor, 0.28F)
+            e.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetTextColor(e.Appearance.BackColor)
         End If
     End Sub
 

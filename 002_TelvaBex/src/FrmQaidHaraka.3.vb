@@ -190,7 +190,7 @@ Partial Public Class FrmQaidHaraka
         ColumnPlan().PreparePrint(printableComponentLink1)
         printableComponentLink1.RightToLeftLayout = True
         ' The header frame is applied last, once the columns and the layout direction are set.
-        SilaReportFrame.Apply(printableComponentLink1, BuildPrintFrame(company))
+        VelratoReportFrame.Apply(printableComponentLink1, BuildPrintFrame(company))
 
         ps.ExportOptions.PrintPreview.DefaultFileName = "تقرير حركة القيود اليومية"
         Return printableComponentLink1
@@ -243,8 +243,8 @@ Partial Public Class FrmQaidHaraka
     Private Sub TreeName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles TreeName.ButtonClick
         ' The delete button is treated like pressing Delete. The click is marked so TreeName_Click
         ' skips the search it would otherwise open.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -284,7 +284,7 @@ Partial Public Class FrmQaidHaraka
 
     Private Sub TreeName_Click(sender As Object, e As EventArgs) Handles TreeName.Click
         ' Skips the click that the delete button already handled.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If TreeName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then TreeName_ButtonClick(Nothing, Nothing)
     End Sub
 End Class

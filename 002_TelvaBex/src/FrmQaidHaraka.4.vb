@@ -173,7 +173,7 @@ Partial Public Class FrmQaidHaraka
         If OBJ.ToDec(TreeCostID.Text) <> 0 Then
             TheFilter &= " AND TreeCostID=" & OBJ.ToDec(TreeCostID.Text)
         End If
-        TheFilter &= VelratoDimensionTags.ProjectCondition("a.ProjectID", ProjectID.Text)
+        TheFilter &= SilaDimensionTags.ProjectCondition("a.ProjectID", ProjectID.Text)
         TheFilter &= VelratoBranchScope.ReportFilter("a.BranchID", BranchID.Text)
         ' The date filter applies only when both dates are set.
         If FromDate.EditValue <> Nothing And ToDate.EditValue <> Nothing Then

@@ -45,7 +45,7 @@ Partial Public Class FrmQaidHaraka
                 WhereStr &= " AND TreeCostID=" & TelvaBexModule.OBJ.ToDec(TreeCostID.Text)
             End If
             WhereStr += SilaDimensionTags.ProjectCondition("b.ProjectID", ProjectID.Text)
-            WhereStr += SilaBranchScope.ReportFilter("b.BranchID", BranchID.Text)
+            WhereStr += VelratoBranchScope.ReportFilter("b.BranchID", BranchID.Text)
             ' The range applies only when both dates are set. The dates are written as yyyy-MM-dd.
             If FromDate.EditValue <> Nothing And ToDate.EditValue <> Nothing Then
                 WhereStr &= " AND a.DocumentDate BETWEEN '" & Format(FromDate.EditValue, "yyyy-MM-dd") & "' AND '" & Format(ToDate.EditValue, "yyyy-MM-dd") & "' "
@@ -97,7 +97,7 @@ Partial Public Class FrmQaidHaraka
                 dimensionSelect += "(SELECT BranchName FROM TblBranch WHERE BranchID=b.BranchID) AS BranchName, "
             End If
 
-            Dim Dts As DataTable = Await SilaReadOnlyDataLoader.ExecuteDataTableAsync(
+            Dim Dts As DataTable = Await VelratoReadOnlyDataLoader.ExecuteDataTableAsync(
                 "SELECT " & DefCurr & "  *, (SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=b.TreeID) AS TreeName, (SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=(SELECT TreeParentID FROM TblTree WHERE TreeID=b.TreeID)) AS TreeParentName, (SELECT TreeCostName FROM TblTreeCost WHERE TreeCostID=b.TreeCostID) AS TreeCostName, " & dimensionSelect & "(SELECT CurrName FROM TblCurrency WHERE CurrID=b.CurrID) AS CurrName, (SELECT DocumentType FROM TblSheet WHERE SheetID=b.DocumentType) AS FormType_Number, (SELECT SheetName FROM TblSheet WHERE SheetID=b.DocumentType) AS DocumentTypeName, Melsavel='0.000' FROM TblQaidNo a JOIN TblQaid b On (a.QaidID=b.QaidID) WHERE a.QaidID=a.QaidID " & WhereStr & whereSt & " ORDER BY a.QaidID ", 30, Nothing)
 
             BindReportGrid(Dts)

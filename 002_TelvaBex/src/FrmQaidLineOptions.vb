@@ -162,10 +162,10 @@ Partial Public Class FrmQaidLineOptions
     ' ===================== منتقيات الأبعاد =====================
 
     Private Sub TreeCostButton(ByVal sender As Object, ByVal e As ButtonPressedEventArgs) Handles TreeCostName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
             ' Marks the click so the Click handler that follows is swallowed and the picker does
             ' not reopen right after clearing.
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeCostID.Text = ""
             TreeCostName.Text = ""
             Return
@@ -174,7 +174,7 @@ Partial Public Class FrmQaidLineOptions
     End Sub
 
     Private Sub TreeCostClick(ByVal sender As Object, ByVal e As EventArgs) Handles TreeCostName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Return
         End If
         PickCostCenter()
@@ -197,8 +197,8 @@ Partial Public Class FrmQaidLineOptions
     End Sub
 
     Private Sub WorkOrderButton(ByVal sender As Object, ByVal e As ButtonPressedEventArgs) Handles GarmetraAmalName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             GarmetraAmalID.Text = ""
             GarmetraAmalName.Text = ""
             GarmetraAmalHarakaType.SelectedIndex = -1
@@ -210,7 +210,7 @@ Partial Public Class FrmQaidLineOptions
     End Sub
 
     Private Sub WorkOrderClick(ByVal sender As Object, ByVal e As EventArgs) Handles GarmetraAmalName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Return
         End If
         PickWorkOrder()
@@ -245,8 +245,8 @@ Partial Public Class FrmQaidLineOptions
     End Sub
 
     Private Sub ProjectButton(ByVal sender As Object, ByVal e As ButtonPressedEventArgs) Handles ProjectName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             SilaDimensionUi.ClearProject(ProjectID, ProjectName, ProjectItemID)
             Return
         End If
@@ -256,7 +256,7 @@ Partial Public Class FrmQaidLineOptions
     End Sub
 
     Private Sub ProjectClick(ByVal sender As Object, ByVal e As EventArgs) Handles ProjectName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Return
         End If
         If ProjectName.Enabled Then

@@ -348,7 +348,7 @@ Partial Public Class FrmQaidMaly
         Dim deleteFeedback = ""
         Dim deleteAccepted As Boolean = False
         Try
-            Dim QaidEditor = New SilaQaidDocumentCommandService(SilaFinancialStatementsSchemaService.ResolveConnectionString(Nothing))
+            Dim QaidEditor = New SilaQaidDocumentCommandService(VelratoFinancialStatementsSchemaService.ResolveConnectionString(Nothing))
             deleteAccepted = QaidEditor.TryDeleteEditableLine(
                 OBJ.ToDec(QaidID.Text, Nothing),
                 OBJ.ToDec(DocumentType_Sheet, Nothing),

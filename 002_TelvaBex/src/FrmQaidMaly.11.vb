@@ -70,7 +70,7 @@ Partial Public Class FrmQaidMaly
     ''' to one line. GridIndex uses the same ordering as ORDER BY, so it follows display order.
     ''' </summary>
     Private Function QaidGridBuildRowsSql(qaidIDValue As Long, Optional idNumberValue As Long = 0) As String
-        Dim orderSql As String = SilaDocumentLineOrder.ReadOrderSql(OBJ.SQLconn.ConnectionString, False, "a")
+        Dim orderSql As String = VelratoDocumentLineOrder.ReadOrderSql(OBJ.SQLconn.ConnectionString, False, "a")
         Dim sql As String = "SELECT ROW_NUMBER() OVER (order by " & orderSql & ") AS GridIndex, " &
                             "(SELECT TOP(1) TreeNum + '-' + TreeName FROM TblTree WITH (NOLOCK) WHERE TreeID=a.TreeID) AS TreeName, " &
                             "(SELECT TOP(1) CONVERT(nvarchar, TreeCostID) + '-' + TreeCostName FROM TblTreeCost WITH (NOLOCK) WHERE TreeCostID=a.TreeCostID) AS TreeCostName, " &
@@ -138,7 +138,7 @@ Partial Public Class FrmQaidMaly
         ' requestVersion lets the check below detect a newer load that started during this query.
         Interlocked.Increment(QaidGridSavedRowRefreshRequestVersion)
         Dim requestVersion As Integer = Interlocked.Increment(QaidGridLoadVersion)
-        Dim dataSet As DataSet = SilaReadOnlyDataLoader.ExecuteDataSetBatchWithConnection(
+        Dim dataSet As DataSet = VelratoReadOnlyDataLoader.ExecuteDataSetBatchWithConnection(
             {QaidGridBuildRowsSql(qaidIDValue, savedIDNumber)},
             15,
             connectionString,
@@ -204,13 +204,13 @@ Partial Public Class FrmQaidMaly
     ''' An empty name from the cache counts as a miss and is read from the database.
     ''' </summary>
     Private Function TreeCostNameCached(treeCostId As Long) As String
-        Dim name As String = SilaInvoiceStartupCache.GetTreeCostName(treeCostId)
+        Dim name As String = VelratoInvoiceStartupCache.GetTreeCostName(treeCostId)
         If name <> "" Then Return name
         Return OBJ.GetValue("SELECT TreeCostName FROM TblTreeCost WHERE TreeCostID=" & treeCostId, "TreeCostName")
     End Function
 
     Private Function CurrencyNameCached(currId As Long) As String
-        Dim name As String = SilaInvoiceStartupCache.GetCurrencyName(currId)
+        Dim name As String = VelratoInvoiceStartupCache.GetCurrencyName(currId)
         If name <> "" Then Return name
         Return OBJ.GetValue("SELECT CurrName FROM TblCurrency WHERE CurrID=" & currId, "CurrName")
     End Function

@@ -18,9 +18,9 @@ Partial Public Class FrmQaidMaly
         SilaDocumentStateMark.Attach(Me, GridControl1, LblTitel, DeletedDocumentLable, DonDocumentLable, TarhelQaidLable)
         colTreeParentName.Caption = SilaSubLedgerDisplay.ParentCaption()
         SilaQaidLineSqlWriter.TreeParentNameSql = Function(legacy As String) SilaSubLedgerDisplay.ParentNameSql("a.TreeID", legacy)
-        SilaQaidLineSqlWriter.PartyNameSql = Function() SilaPartyLinkService.PartyNameSql("a.TreeID")
-        SilaQaidLineSqlWriter.PartyIdentitySql = Function(control As Boolean) SilaPartyLinkService.PartyIdentitySql("a.TreeID", control)
-        SilaQaidLineSqlWriter.PartyLeafResolver = Function(partyConnection As SqlConnection, partyTransaction As SqlTransaction, partyID As Long, controlTreeID As Long) SilaPartyLinkService.ResolvePostingAccountWithin(partyConnection, partyTransaction, partyID, controlTreeID, "", SilaPartyLinkService.CurrentUserNumber())
+        SilaQaidLineSqlWriter.PartyNameSql = Function() VelratoPartyLinkService.PartyNameSql("a.TreeID")
+        SilaQaidLineSqlWriter.PartyIdentitySql = Function(control As Boolean) VelratoPartyLinkService.PartyIdentitySql("a.TreeID", control)
+        SilaQaidLineSqlWriter.PartyLeafResolver = Function(partyConnection As SqlConnection, partyTransaction As SqlTransaction, partyID As Long, controlTreeID As Long) VelratoPartyLinkService.ResolvePostingAccountWithin(partyConnection, partyTransaction, partyID, controlTreeID, "", VelratoPartyLinkService.CurrentUserNumber())
         SilaAccountQuickActions.Attach(TreeName, TreeID, Function() QaidQuickActionContext(TreeID, TreeName), Nothing)
         SilaAccountQuickActions.Attach(TreeName_Erad, TreeID_Erad, Function() QaidQuickActionContext(TreeID_Erad, TreeName_Erad), Nothing)
         ' IsQaidFirst is synced once now and then kept in step with GroupQaidRow whenever that
@@ -52,7 +52,7 @@ Partial Public Class FrmQaidMaly
             ' A book whose branch is outside the allowed scope is treated exactly like a missing
             ' book, so the next check closes the form.
             If Not IsNothing(Sheet) AndAlso Sheet.Rows.Count > 0 AndAlso Sheet.Columns.Contains("BranchID") _
-                AndAlso Not SilaBranchScope.BookAllowed(SilaDimensionTags.ToId(Sheet.Rows(0)("BranchID"))) Then Sheet = Nothing
+                AndAlso Not VelratoBranchScope.BookAllowed(SilaDimensionTags.ToId(Sheet.Rows(0)("BranchID"))) Then Sheet = Nothing
             If IsNothing(Sheet) OrElse Sheet.Rows.Count = 0 Then
                 XtraMessageBox.Show("يجـب تكوين دفـتـر أولا", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning) : Me.Close() : Exit Sub
             Else
@@ -62,13 +62,13 @@ Partial Public Class FrmQaidMaly
             End If
         ElseIf FormType_Number <> 0 Then
             'ربط الفورم بدفتر - استخدام TblGroupAndSheet لتحديد الدفاتر المسموحة
-            Dim where As String = SilaBranchScope.BookCondition("BranchID")
+            Dim where As String = VelratoBranchScope.BookCondition("BranchID")
             ' When a user is set, only the books linked to that user's group can be offered.
             If OBJ.ToDec(User, Nothing) <> 0 Then where &= " AND SheetID IN (SELECT SheetID FROM TblGroupAndSheet WHERE GroupNo=(SELECT GroupNo FROM TblUser WHERE UserNo=" & User & "))"
             ' The ORDER BY is added to the end of the condition, so it must stay last. The same
             ' condition is reused in the search query below, which therefore lists books in the
             ' same order.
-            If SilaBranchScope.BookOrderKey("BranchID") <> "0" Then where &= " ORDER BY " & SilaBranchScope.BookOrderKey("BranchID") & ", SheetID"
+            If VelratoBranchScope.BookOrderKey("BranchID") <> "0" Then where &= " ORDER BY " & VelratoBranchScope.BookOrderKey("BranchID") & ", SheetID"
             Sheet = OBJ.GetDataTable("SELECT * FROM TblSheet WHERE Del<>1 AND DocumentType=" & FormType_Number & where)
             ' 2) إختار دفتر
             If IsNothing(Sheet) OrElse Sheet.Rows.Count = 0 Then
@@ -83,10 +83,10 @@ Partial Public Class FrmQaidMaly
                             ' The branch label is filled only when the book has a BranchID and a
                             ' branch session is active; otherwise it stays "". Labels caches the
                             ' names so each branch is looked up once.
-                            Dim bl = If(hasBranch AndAlso SilaBranchSession.Active(), SilaBranchScope.BookBranchLabel(CLng(OBJ.ToDec(R("BranchID"), Nothing)), Labels), "")
+                            Dim bl = If(hasBranch AndAlso SilaBranchSession.Active(), VelratoBranchScope.BookBranchLabel(CLng(OBJ.ToDec(R("BranchID"), Nothing)), Labels), "")
                             Tbl.Rows.Add(0, CLng(OBJ.ToDec(R("SheetID"), Nothing)), R("SheetName"), R("TblNoName"), bl)
                         Next
-                        Fs.DT = Tbl : Fs.GridView1.Columns.ColumnByName("colName").Caption = "اسـم الدفتر" : SilaBranchScope.ShowBookBranchColumn(Fs) : Fs.Height = 400 : Fs.Text = "الـرجـاء إخـتـيـار دفـتـر"
+                        Fs.DT = Tbl : Fs.GridView1.Columns.ColumnByName("colName").Caption = "اسـم الدفتر" : VelratoBranchScope.ShowBookBranchColumn(Fs) : Fs.Height = 400 : Fs.Text = "الـرجـاء إخـتـيـار دفـتـر"
                         Try
                             Fs.ShowDialog()
                             ' A ReturnedNo of 0 means the dialog was cancelled, and the form
@@ -127,7 +127,7 @@ Partial Public Class FrmQaidMaly
         Me.Name = LblTitel.Text : Sheet_DR = Sheet.Rows(0)
         VelratoDocumentNumbering.ApplyNumberEditor(DocumentNo, Sheet_DR)
         _sheetBranchId = If(Sheet.Columns.Contains("BranchID"), SilaDimensionTags.ToId(Sheet_DR("BranchID")), 0L)
-        SilaBranchBookNotice.ShowOnce(Me, CLng(DocumentType_Sheet), _sheetBranchId, SaveStatus, Nothing)
+        VelratoBranchBookNotice.ShowOnce(Me, CLng(DocumentType_Sheet), _sheetBranchId, SaveStatus, Nothing)
         Sheet_QaidCurrID = OBJ.ToDec(Sheet_DR("QaidCurrID"), Nothing)
         Sheet_QaidTreeCostID = OBJ.ToDec(Sheet_DR("QaidTreeCostID"), Nothing)
         Sheet_QaidBottomNote = Sheet_DR("QaidBottomNote").ToString : Sheet_QaidDocumentSing = Sheet_DR("QaidDocumentSing").ToString
@@ -140,7 +140,7 @@ Partial Public Class FrmQaidMaly
         Else
             LblTitel.Text = SelectedSheetName
         End If
-        SilaWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.LightSlateGray)
+        VelratoWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.LightSlateGray)
         GridView1.OptionsView.RowAutoHeight = True
         LineQaid_Rase2_Repo = New RepositoryItemMemoEdit
         LineQaid_Rase2_Repo.WordWrap = True

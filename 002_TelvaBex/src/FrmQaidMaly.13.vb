@@ -298,8 +298,8 @@ contin:
 
         ' Branch-database checks run before the zero-ID check and may refuse seeded or answered
         ' journal documents.
-        If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseSeededDocument(Me, VelratoBranchHeader.Journal, OBJ.ToDec(QaidID.Text, Nothing), 0, True) Then Exit Sub
-        If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseAnsweredDocument(Me, VelratoBranchHeader.Journal, OBJ.ToDec(QaidID.Text, Nothing), 0, True) Then Exit Sub
+        If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseSeededDocument(Me, SilaBranchHeader.Journal, OBJ.ToDec(QaidID.Text, Nothing), 0, True) Then Exit Sub
+        If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseAnsweredDocument(Me, SilaBranchHeader.Journal, OBJ.ToDec(QaidID.Text, Nothing), 0, True) Then Exit Sub
 
         'Delete Qaid
         If OBJ.ToDec(QaidID.Text, Nothing) = 0 Then Exit Sub

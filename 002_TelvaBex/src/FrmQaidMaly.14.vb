@@ -302,7 +302,7 @@ Partial Public Class FrmQaidMaly
 
         printableComponentLink1.PrintingSystem.ExportOptions.PrintPreview.DefaultFileName = Title & QaidMalyID.Text
 
-        SilaReportFrame.Apply(printableComponentLink1, BuildQaidPrintFrame(Title, debitTotalText, creditTotalText))
+        VelratoReportFrame.Apply(printableComponentLink1, BuildQaidPrintFrame(Title, debitTotalText, creditTotalText))
 
         ' The viewer gets the link as its source before the document is created, and is refreshed
         ' on both sides of CreateDocument.

@@ -10,7 +10,7 @@ Partial Public Class FrmQaidMaly
     ''' </summary>
     Public Sub GarmetraAmalQaid(TempGarmetraAmalQaidType As String)
         '========================================= قيد تحميل تكلفة الصنع الإضافية
-        Dim QaidFragment As String = VelratoDimensionTags.QaidFragment(VelratoDimensionTags.WorkOrderProjectId(GarmetraAmalID.Text), BranchID.Text, VelratoDimensionTags.WorkOrderProjectItemId(GarmetraAmalID.Text))
+        Dim QaidFragment As String = SilaDimensionTags.QaidFragment(SilaDimensionTags.WorkOrderProjectId(GarmetraAmalID.Text), BranchID.Text, SilaDimensionTags.WorkOrderProjectItemId(GarmetraAmalID.Text))
         ' QaidFragment above is built once from the order's project, branch and project item.
         ' Every line of every kind is tagged with it.
         If TempGarmetraAmalQaidType = "TahmelCost" Then

@@ -26,7 +26,7 @@ Imports DevExpress.XtraSpreadsheet
 Imports DevExpress.Spreadsheet.Drawings
 Imports DevExpress.XtraExport.Helpers
 Imports DevExpress.Data.Helpers
-Imports TelvaBex.VelratoDimensionTags
+Imports TelvaBex.SilaDimensionTags
 Imports TelvaBex.VelratoQaidCalculationEngine
 Imports TelvaBex.VelratoQaidAutoSaveGuard
 Imports TelvaBex.VelratoQaidReportHelper

@@ -25,9 +25,9 @@ Partial Public Class FrmQaidMaly
         ' When the cost centre is read-only, only the project fields are filled. Otherwise the
         ' picker may also set the cost centre.
         If TreeCostName.ReadOnly Then
-            VelratoDimensionUi.PickProjectAndItem(QaidProjectID, QaidProjectName, QaidProjectItemID)
+            SilaDimensionUi.PickProjectAndItem(QaidProjectID, QaidProjectName, QaidProjectItemID)
         Else
-            VelratoDimensionUi.PickProjectAndItem(QaidProjectID, QaidProjectName, QaidProjectItemID, TreeCostID, TreeCostName)
+            SilaDimensionUi.PickProjectAndItem(QaidProjectID, QaidProjectName, QaidProjectItemID, TreeCostID, TreeCostName)
         End If
     End Sub
 
@@ -36,7 +36,7 @@ Partial Public Class FrmQaidMaly
             QaidProjectName_ButtonClick(Nothing, Nothing)
         ElseIf (e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete) AndAlso
                Not QaidProjectName.ReadOnly AndAlso QaidProjectName.Enabled Then
-            VelratoDimensionUi.ClearProject(QaidProjectID, QaidProjectName, QaidProjectItemID)
+            SilaDimensionUi.ClearProject(QaidProjectID, QaidProjectName, QaidProjectItemID)
         End If
     End Sub
 
@@ -83,7 +83,7 @@ Partial Public Class FrmQaidMaly
                 Dim SQLString As String = "SELECT *, (SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID) AS TreeName, " &
                     "(SELECT TreeCostName FROM TblTreeCost WHERE TreeCostID=a.TreeCostID) AS TreeCostName, " &
                     "CASE WHEN ISNULL(a.ProjectID,0)>0 THEN CONVERT(nvarchar(20),a.ProjectID) ELSE N'' END AS QaidProjectID, " &
-                    If(VelratoDimensionUi.ProjectItemsReady(),
+                    If(SilaDimensionUi.ProjectItemsReady(),
                     "CASE WHEN ISNULL(a.ProjectID,0)>0 AND ISNULL(a.ProjectItemID,0)>0 THEN CONVERT(nvarchar(20),a.ProjectItemID) ELSE N'' END AS QaidProjectItemID, ",
                     "") &
                     "(SELECT ProjectName FROM TblProject WHERE ProjectID=a.ProjectID) AS QaidProjectName, " &
@@ -361,7 +361,7 @@ Partial Public Class FrmQaidMaly
                 ' dirty. A freshly loaded entry starts clean.
                 is_Dirty = False
                 QaidGridQueueInitialEntryFocus()
-                VelratoDeletedDocumentUi.Apply(Me, OBJ.ToDec(Del.Text) = 1)
+                SilaDeletedDocumentUi.Apply(Me, OBJ.ToDec(Del.Text) = 1)
             End If
         End If
 

@@ -70,7 +70,7 @@ Partial Public Class FrmQaidMaly
 
         ' جلب آخر QaidID بناءً على DocumentNo + DocumentType
         Dim lastQaidID As Decimal = 0
-        Using cn As New SqlConnection(SilaFinancialStatementsSchemaService.ResolveConnectionString(Nothing))
+        Using cn As New SqlConnection(VelratoFinancialStatementsSchemaService.ResolveConnectionString(Nothing))
             cn.Open()
             ' Several entries can share a document number. The highest QaidID of this document
             ' type is the one opened.
@@ -108,7 +108,7 @@ Partial Public Class FrmQaidMaly
                 currentTreeCostID = OBJ.ToDec(UserDr("TreeCostID"))
             End If
             Dim vPrevQuery As String =
-                SilaQaidDocumentWorkflow.BuildNavigationQuery(
+                VelratoQaidDocumentWorkflow.BuildNavigationQuery(
                     OBJ.ToDec(QaidID.Text),
                     OBJ.ToDec(DocumentType_Sheet),
                     OBJ.ToDec(User),
@@ -144,7 +144,7 @@ Partial Public Class FrmQaidMaly
                 currentTreeCostID = OBJ.ToDec(UserDr("TreeCostID"))
             End If
             Dim vNextQuery As String =
-                SilaQaidDocumentWorkflow.BuildNavigationQuery(
+                VelratoQaidDocumentWorkflow.BuildNavigationQuery(
                     OBJ.ToDec(QaidID.Text),
                     OBJ.ToDec(DocumentType_Sheet),
                     OBJ.ToDec(User),
@@ -212,7 +212,7 @@ Partial Public Class FrmQaidMaly
             Exit Sub
         End If
 
-        If e.KeyCode = Keys.Escape AndAlso SilaEscClose.ShouldClose(Me) Then
+        If e.KeyCode = Keys.Escape AndAlso VelratoEscClose.ShouldClose(Me) Then
             Close()
         End If
     End Sub
@@ -324,8 +324,8 @@ Partial Public Class FrmQaidMaly
     Private Sub CurrName_ButtonClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles CurrName.ButtonClick
         ' The delete button is turned into a Delete key press so clicking and typing share one
         ' clearing path. No search dialog opens.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             CurrName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If

@@ -105,7 +105,7 @@ Partial Public Class FrmQaidMaly
     Private Sub CurrName_Click(sender As Object, e As EventArgs) Handles CurrName.Click
         ' A click on the delete button was already handled by ButtonClick and must not also open
         ' the picker.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
         If CurrName.Properties.TextEditStyle = 0 Then Return
         CurrName_ButtonClick(Nothing, Nothing)
     End Sub
@@ -125,9 +125,9 @@ Partial Public Class FrmQaidMaly
         Dim BackColor = Color.Empty
         ' A grey background marks a currency that differs from ProgDr's CurrID.
         If OBJ.ToDec(CurrID.Text) <> ProgDr.Item("CurrID") Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(CurrName, Color.DarkGray)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(CurrName, Color.DarkGray)
         Else
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(CurrName, BackColor)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(CurrName, BackColor)
         End If
         If OBJ.ToDec(CurrID.Text) = 0 Then BackColor = CurrName.BackColor
     End Sub
@@ -235,7 +235,7 @@ Partial Public Class FrmQaidMaly
         ' Runs unless the entry has a QaidID but no QaidMalyID.
         If Not (OBJ.ToDec(QaidMalyID.Text) = 0 And OBJ.ToDec(QaidID.Text) <> 0) Then
             Dim v As Object = OBJ.ToDec(OBJ.GetValue("SELECT QaidDon FROM TblQaidNo WHERE QaidID=" & OBJ.ToDec(QaidID.Text), "QaidDon"))
-            Dim action = SilaDocumentStateAction.LockActionFor(v)
+            Dim action = VelratoDocumentStateAction.LockActionFor(v)
             If Not IsNothing(UserDr) AndAlso
                Not SilaPermissionEvaluator.CanLockDocument("accounting.journal." & action.ToLowerInvariant()) Then
                 Dim ActionName = If(action = "Unlock", "فتح القفل", "قفل وفتح")
@@ -261,7 +261,7 @@ Partial Public Class FrmQaidMaly
 
             Dim CurrentQaidID As Object = OBJ.ToDec(QaidID.Text)
             Dim toggleError As String = ""
-            Dim toggleResult = SilaHospitalFinancialScope.TryToggleJournalReviewed(OBJ.SQLconn, CurrentQaidID, 5000, toggleError)
+            Dim toggleResult = VelratoHospitalFinancialScope.TryToggleJournalReviewed(OBJ.SQLconn, CurrentQaidID, 5000, toggleError)
             ' A negative result means the toggle failed. The wait form is closed first so it does
             ' not hide the message.
             If toggleResult < 0 Then
@@ -296,8 +296,8 @@ Partial Public Class FrmQaidMaly
 
     Private Sub GarmetraAmalName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles GarmetraAmalName.ButtonClick
         ' The delete button reuses the same clearing path as the Delete key.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             GarmetraAmalName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
@@ -364,7 +364,7 @@ Partial Public Class FrmQaidMaly
         End If
     End Sub
     Private Sub GarmetraAmalName_Click(sender As Object, e As EventArgs) Handles GarmetraAmalName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
         If GarmetraAmalName.Properties.TextEditStyle = 0 Then Return
         GarmetraAmalName_ButtonClick(Nothing, Nothing)
     End Sub
@@ -374,13 +374,13 @@ Partial Public Class FrmQaidMaly
         ' Each work order state has its own colour. State 3 is the stopped state the picker
         ' refuses.
         If OBJ.ToDec(GarmetraAmalState.Text) = 0 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, BackColor)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, BackColor)
         ElseIf OBJ.ToDec(GarmetraAmalState.Text) = 1 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.Orange)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.Orange)
         ElseIf OBJ.ToDec(GarmetraAmalState.Text) = 2 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.MediumSeaGreen)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.MediumSeaGreen)
         ElseIf OBJ.ToDec(GarmetraAmalState.Text) = 3 Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.LightCoral)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(GarmetraAmalName, Color.LightCoral)
         End If
         If OBJ.ToDec(GarmetraAmalState.Text) = 0 Then BackColor = GarmetraAmalName.BackColor
     End Sub

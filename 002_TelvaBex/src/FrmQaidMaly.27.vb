@@ -261,7 +261,7 @@ Partial Public Class FrmQaidMaly
     Private Sub AttachDocumentClassification(sender As Object, e As EventArgs) Handles MyBase.Load
         ' Unsaved or negative IDs map to 0. Documents linked to a source document show that their
         ' level follows the source.
-        SilaDocumentClassificationBinding.Attach(Me, ClassificationEditor,
+        VelratoDocumentClassificationBinding.Attach(Me, ClassificationEditor,
             Function() New VelratoDocumentClassificationIdentity(
                 "journal", Math.Max(0L, CLng(OBJ.ToDec(QaidID.Text))), 0),
             Function() If(QaidIsSourceLinkedDocument() AndAlso OBJ.ToDec(QaidID.Text) > 0,
@@ -303,11 +303,11 @@ Partial Public Class FrmQaidMaly
         Else
             Return
         End If
-        SilaDocumentEditState.ShowRefusal(Me, reason, QaidID.Text)
+        VelratoDocumentEditState.ShowRefusal(Me, reason, QaidID.Text)
     End Sub
 
     Private Sub AttachLockedEditHints(sender As Object, e As EventArgs) Handles MyBase.Load
-        SilaDocumentEditState.WatchGridAttempts(GridControl1, AddressOf QaidShowLockedEditHint)
+        VelratoDocumentEditState.WatchGridAttempts(GridControl1, AddressOf QaidShowLockedEditHint)
     End Sub
 
     ''' <summary>

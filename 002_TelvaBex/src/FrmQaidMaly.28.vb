@@ -18,8 +18,8 @@ Partial Public Class FrmQaidMaly
         If Not QaidQuickCanEdit() OrElse
            _qaidQuickBook Is Nothing OrElse
            Not GridView1.ActiveEditor Is Nothing OrElse
-           (_qaidQuickState.State <> SilaQaidEntryState.Ready AndAlso
-            _qaidQuickState.State <> SilaQaidEntryState.Editing) Then
+           (_qaidQuickState.State <> VelratoQaidEntryState.Ready AndAlso
+            _qaidQuickState.State <> VelratoQaidEntryState.Editing) Then
             Return False
         End If
 
@@ -110,7 +110,7 @@ Partial Public Class FrmQaidMaly
             End If
 
             If manageState Then
-                stateStarted = _qaidQuickState.TryBegin(SilaQaidEntryState.Saving)
+                stateStarted = _qaidQuickState.TryBegin(VelratoQaidEntryState.Saving)
                 ' If another operation holds the state, result stays Nothing, so no message is
                 ' shown.
                 If Not stateStarted Then Return False
@@ -146,7 +146,7 @@ Partial Public Class FrmQaidMaly
             GridView1.RefreshData()
             Return True
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "FrmQaidMaly.SaveLineOrder", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "FrmQaidMaly.SaveLineOrder", "", Nothing)
             If sqlWriteStarted Then _qaidKnownSaveNeedsReload = True
             result = VelratoQaidLineSaveResult.Failure("", "", If(sqlWriteStarted,
                                                                "COMMIT_OUTCOME_UNKNOWN",
@@ -203,16 +203,16 @@ Partial Public Class FrmQaidMaly
 
     Friend Sub QaidQuickInitializeMode()
         ' Quick grid mode is never used for MardodPayShra documents.
-        _qaidQuickGridEnabled = SilaQaidQuickGridMode.Resolve() = VelratoQaidEntryMode.QuickGrid AndAlso Not MardodPayShra
+        _qaidQuickGridEnabled = VelratoQaidQuickGridMode.Resolve() = VelratoQaidEntryMode.QuickGrid AndAlso Not MardodPayShra
         _qaidQuickInitFailed = False
         If _qaidQuickGridEnabled Then
             ' Two tries, each building every service again. If both fail, _qaidQuickInitFailed
             ' stays True and the caller is expected to call QaidQuickInitFailedClose.
             For attempt As Integer = 1 To 2
                 Try
-                    _qaidQuickBook = New SilaQaidLineBook()
-                    _qaidQuickState = New SilaQaidEntryCoordinator()
-                    Dim connectionString As String = SilaFinancialStatementsSchemaService.ResolveConnectionString(Nothing)
+                    _qaidQuickBook = New VelratoQaidLineBook()
+                    _qaidQuickState = New VelratoQaidEntryCoordinator()
+                    Dim connectionString As String = VelratoFinancialStatementsSchemaService.ResolveConnectionString(Nothing)
                     _qaidQuickWriter = New SilaQaidLineSqlWriter(connectionString, CLng(DocumentType_Sheet))
                     _qaidQuickSaver = New SilaQaidLineSaveCoordinator(_qaidQuickWriter)
                     _qaidQuickFirstLineCommitter = New SilaQaidFirstLineCommitService(connectionString)
@@ -331,7 +331,7 @@ Partial Public Class FrmQaidMaly
         If QaidColumnAvailable(colGarmetraAmalHarakaType) Then list.Add(colGarmetraAmalHarakaType)
         list.Add(colLineDate)
         If SilaDimensionUi.ProjectsEnabled() Then
-            If Not SilaProjectSettings.IsRequiredCached() Then
+            If Not VelratoProjectSettings.IsRequiredCached() Then
                 list.Add(colProjectName)
             End If
             If SilaDimensionUi.ProjectItemsReady() AndAlso
@@ -359,7 +359,7 @@ Partial Public Class FrmQaidMaly
         _qaidColumnPrefsLoaded = True
         _qaidPrefsNeedMigration = False
         Try
-            Dim values = SilaUserScreenOptionService.Load(SilaFinancialStatementsSchemaService.ResolveConnectionString(Nothing),
+            Dim values = VelratoUserScreenOptionService.Load(VelratoFinancialStatementsSchemaService.ResolveConnectionString(Nothing),
                                                           MedicalClinicalSql.UserNo(), "FrmQaidMaly")
             Dim raw As String = Nothing
             If values IsNot Nothing AndAlso values.TryGetValue("QuickGrid.OptionalColumns", raw) Then
@@ -448,7 +448,7 @@ Partial Public Class FrmQaidMaly
 
     Friend Function QaidSubLedgerLayoutActive() As Boolean
         Return _qaidQuickGridEnabled AndAlso
-               SilaPartyLinkService.Active()
+               VelratoPartyLinkService.Active()
     End Function
 
     Private Function QaidSubLedgerManagedColumns() As GridColumn()

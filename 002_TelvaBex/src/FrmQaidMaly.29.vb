@@ -132,7 +132,7 @@ Partial Public Class FrmQaidMaly
         If dashPos > 0 Then
             Dim numPart As String = text.Substring(0, dashPos).Trim
             If numPart.All(AddressOf Char.IsDigit) Then
-                Return VelratoAccountDisplay.NumberAndName(text.Substring(0, dashPos).Trim, text.Substring(dashPos + 1).Trim)
+                Return SilaAccountDisplay.NumberAndName(text.Substring(0, dashPos).Trim, text.Substring(dashPos + 1).Trim)
             End If
         End If
 
@@ -464,7 +464,7 @@ Partial Public Class FrmQaidMaly
                                                             .CanEditLine = canEdit,
                                                             .AllowCostCenter = Not TreeCostName.ReadOnly,
                                                             .AllowWorkOrder = GarmetraAmalName.Enabled AndAlso Not GarmetraAmalName.ReadOnly,
-                                                            .ShowProject = colProjectName.Visible OrElse VelratoDimensionUi.ProjectsEnabled(),
+                                                            .ShowProject = colProjectName.Visible OrElse SilaDimensionUi.ProjectsEnabled(),
                                                             .AllowProject = QaidProjectName.Enabled AndAlso Not QaidProjectName.ReadOnly,
                                                             .BranchText = If(BranchName.Visible, BranchName.Text.Trim, "")}
                 options.ShowDialog(Me)

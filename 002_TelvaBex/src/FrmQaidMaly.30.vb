@@ -47,7 +47,7 @@ Partial Public Class FrmQaidMaly
             costCenterRequired = False
         End Try
 
-        Dim projectReq As Boolean = SilaProjectSettings.IsRequiredCached()
+        Dim projectReq As Boolean = VelratoProjectSettings.IsRequiredCached()
         Return New VelratoQaidLineValidationContext With {
             .DefaultCurrencyID = QaidQuickDefaultCurrencyID(),
             .DefaultCurrencyName = QaidQuickDefaultCurrencyName(),
@@ -72,7 +72,7 @@ Partial Public Class FrmQaidMaly
     End Function
 
     Private Function QaidQuickEnsureEntryDraft() As VelratoQaidLineDraft
-        If _qaidQuickBook Is Nothing Then _qaidQuickBook = New SilaQaidLineBook
+        If _qaidQuickBook Is Nothing Then _qaidQuickBook = New VelratoQaidLineBook
 
         Dim draft As VelratoQaidLineDraft = _qaidQuickBook.EnsureEntryDraft(QaidQuickDefaultCurrencyID(), QaidQuickDefaultCurrencyName())
         QaidQuickPopulateDocumentFields(draft)
@@ -225,7 +225,7 @@ Partial Public Class FrmQaidMaly
             Try
                 loaded = _qaidQuickWriter.LoadLines(currentQaidID)
             Catch retryEx As Exception
-                SilaFailureDiagnostics.Capture(retryEx, "FrmQaidMaly.ReloadPersisted", "", Nothing)
+                VelratoFailureDiagnostics.Capture(retryEx, "FrmQaidMaly.ReloadPersisted", "", Nothing)
                 QaidQuickShowLoadFailed(_qaidQuickLoadVersion, currentQaidID, focusedRowIDNumber, False)
                 Return
             End Try
@@ -344,7 +344,7 @@ Partial Public Class FrmQaidMaly
         _qaidOrderDiscardApproved = False
         Interlocked.Increment(_qaidQuickLoadVersion)
         _qaidQuickLoading = False
-        _qaidQuickBook = New SilaQaidLineBook
+        _qaidQuickBook = New VelratoQaidLineBook
         GridControl1.DataSource = _qaidQuickBook.Lines
         _qaidQuickLoadFailed = False
         If Not BarQaidTaswya Then QaidQuickEnsureEntryDraft()
@@ -375,7 +375,7 @@ Partial Public Class FrmQaidMaly
             ' A validation message box is open, or another operation is running. Re-entrant saves
             ' triggered while the modal is up are refused as BUSY.
             If _qaidQuickShowingValidation OrElse
-               (_qaidQuickState.State <> SilaQaidEntryState.Idle AndAlso _qaidQuickState.State <> SilaQaidEntryState.Editing) Then
+               (_qaidQuickState.State <> VelratoQaidEntryState.Idle AndAlso _qaidQuickState.State <> VelratoQaidEntryState.Editing) Then
                 Return VelratoQaidLineSaveResult.Failure("", "", "BUSY")
             End If
         End If
@@ -390,11 +390,11 @@ Partial Public Class FrmQaidMaly
         ' An untouched row is treated as empty and is never saved or validated.
         If Not line.HasStarted Then Return VelratoQaidLineSaveResult.EmptyResult()
 
-        SilaQaidLineValidator.ApplyDefaultNote(line, QaidNote.Text)
+        VelratoQaidLineValidator.ApplyDefaultNote(line, QaidNote.Text)
         QaidQuickPopulateDocumentFields(line)
         Dim validationContext As VelratoQaidLineValidationContext = QaidQuickValidationContext()
-        SilaQaidLineValidator.Normalize(line, validationContext)
-        Dim validation As VelratoQaidLineValidationResult = SilaQaidLineValidator.Validate(line, validationContext)
+        VelratoQaidLineValidator.Normalize(line, validationContext)
+        Dim validation As VelratoQaidLineValidationResult = VelratoQaidLineValidator.Validate(line, validationContext)
         If validation.State = SilaQaidLineValidationState.Empty Then Return VelratoQaidLineSaveResult.EmptyResult()
         If validation.State <> SilaQaidLineValidationState.Valid Then
             Dim incomplete As VelratoQaidLineSaveResult = VelratoQaidLineSaveResult.Incomplete(validation)
@@ -413,7 +413,7 @@ Partial Public Class FrmQaidMaly
 
         ' The Saving state is entered only after validation and the budget prompt, so a rejected
         ' or cancelled line never leaves the state busy.
-        If manageState AndAlso Not _qaidQuickState.TryBegin(SilaQaidEntryState.Saving) Then
+        If manageState AndAlso Not _qaidQuickState.TryBegin(VelratoQaidEntryState.Saving) Then
             Return VelratoQaidLineSaveResult.Failure("", "", "BUSY")
         End If
 
@@ -459,12 +459,12 @@ Partial Public Class FrmQaidMaly
                 _qaidQuickBook.PromoteSaved(line)
                 QaidQuickAfterLineSaved(line, isNewLine)
                 QaidQuickRefreshTotals()
-                SilaQaidQuickGridDiagnostics.Write("SAVE_OK", requestID, line.QaidID, line.IDNumber, SilaQaidEntryState.Saving, "", stopwatch.ElapsedMilliseconds)
+                VelratoQaidQuickGridDiagnostics.Write("SAVE_OK", requestID, line.QaidID, line.IDNumber, VelratoQaidEntryState.Saving, "", stopwatch.ElapsedMilliseconds)
                 Return result
             End If
 
             QaidRecordNativeSaveFailure(result.ErrorCode)
-            SilaQaidQuickGridDiagnostics.Write("SAVE_FAILED", requestID, line.QaidID, line.IDNumber, SilaQaidEntryState.Saving, result.ErrorCode, stopwatch.ElapsedMilliseconds)
+            VelratoQaidQuickGridDiagnostics.Write("SAVE_FAILED", requestID, line.QaidID, line.IDNumber, VelratoQaidEntryState.Saving, result.ErrorCode, stopwatch.ElapsedMilliseconds)
             If showMessage Then QaidQuickShowValidation(result)
             Return result
         Catch ex As Exception
@@ -476,10 +476,10 @@ Partial Public Class FrmQaidMaly
             If knownSaveResult IsNot Nothing Then
                 _qaidKnownSaveNeedsReload = True
                 line.RequiresReconcile = True
-                SilaQaidQuickGridDiagnostics.Write("SAVE_UI_FAILED", requestID, line.QaidID, line.IDNumber, SilaQaidEntryState.Saving, ex.GetType().Name, stopwatch.ElapsedMilliseconds)
+                VelratoQaidQuickGridDiagnostics.Write("SAVE_UI_FAILED", requestID, line.QaidID, line.IDNumber, VelratoQaidEntryState.Saving, ex.GetType().Name, stopwatch.ElapsedMilliseconds)
                 Return knownSaveResult
             End If
-            SilaQaidQuickGridDiagnostics.Write("SAVE_FAILED", requestID, line.QaidID, line.IDNumber, SilaQaidEntryState.Saving, "SAVE_EXCEPTION", stopwatch.ElapsedMilliseconds)
+            VelratoQaidQuickGridDiagnostics.Write("SAVE_FAILED", requestID, line.QaidID, line.IDNumber, VelratoQaidEntryState.Saving, "SAVE_EXCEPTION", stopwatch.ElapsedMilliseconds)
             Dim failed As VelratoQaidLineSaveResult = VelratoQaidLineSaveResult.Failure("", "", "SAVE_EXCEPTION")
             If showMessage Then QaidQuickShowValidation(failed)
             Return failed

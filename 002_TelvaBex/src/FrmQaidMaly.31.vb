@@ -169,7 +169,7 @@ Partial Public Class FrmQaidMaly
         If Not QaidQuickCanEdit() Then Return False
         ' While a validation message is showing or the entry state has moved past Pristine or
         ' Editing, every key is swallowed so typing cannot change a line in the middle of a save.
-        If _qaidQuickShowingValidation OrElse (_qaidQuickState.State <> SilaQaidEntryState.Pristine AndAlso _qaidQuickState.State <> SilaQaidEntryState.Editing) Then
+        If _qaidQuickShowingValidation OrElse (_qaidQuickState.State <> VelratoQaidEntryState.Pristine AndAlso _qaidQuickState.State <> VelratoQaidEntryState.Editing) Then
             e.Handled = True
             e.SuppressKeyPress = True
             Return True
@@ -376,7 +376,7 @@ Partial Public Class FrmQaidMaly
             If column Is colCurrma AndAlso line.Currma <> 0 Then line.Currda = 0
             If column Is colCurrda AndAlso line.Currda <> 0 Then line.Currma = 0
             If column Is colCurrma OrElse column Is colCurrda OrElse column Is colCurrSarf OrElse column Is colma OrElse column Is colda Then
-                SilaQaidLineValidator.Normalize(line, QaidQuickValidationContext())
+                VelratoQaidLineValidator.Normalize(line, QaidQuickValidationContext())
                 QaidQuickRefreshTotals()
             End If
         Finally

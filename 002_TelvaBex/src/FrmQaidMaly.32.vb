@@ -15,7 +15,7 @@ Partial Public Class FrmQaidMaly
         ' The Return on failure happens before the Try, so the Finally never calls Complete on
         ' another operation's state; past this point every exit path, including the early Returns,
         ' releases the Posting state.
-        If Not _qaidQuickState.TryBegin(SilaQaidEntryState.Posting) Then
+        If Not _qaidQuickState.TryBegin(VelratoQaidEntryState.Posting) Then
             errorText = "يوجد إجراء آخر جارٍ على بنود القيد."
             Return False
         End If
@@ -94,9 +94,9 @@ Partial Public Class FrmQaidMaly
             Return True
         Catch ex As Exception
             errorText = "تعذر التحقق من حفظ جميع بنود القيد."
-            SilaQaidQuickGridDiagnostics.Write( _
+            VelratoQaidQuickGridDiagnostics.Write( _
                 "POST_VERIFY_FAILED", Guid.NewGuid(), CLng(OBJ.ToDec(QaidID.Text, Nothing)), 0L, _
-                SilaQaidEntryState.Posting, "VERIFY_FAILED", 0L)
+                VelratoQaidEntryState.Posting, "VERIFY_FAILED", 0L)
             Return False
         Finally
             _qaidQuickState.Complete()
@@ -128,7 +128,7 @@ Partial Public Class FrmQaidMaly
             If draft IsNot Nothing Then
                 ' Validation is used only to choose which column gets focus, falling back to
                 ' colCurrma.
-                Dim validation = SilaQaidLineValidator.Validate(draft, QaidQuickValidationContext())
+                Dim validation = VelratoQaidLineValidator.Validate(draft, QaidQuickValidationContext())
                 QaidQuickFocusLine(draft, QaidQuickColumn(validation.FocusField, colCurrma), True)
             End If
             Return True
@@ -178,11 +178,11 @@ Partial Public Class FrmQaidMaly
     Private Sub QaidQuickShowLoadFailed(requestVersion As Integer, requestedQaidID As Long, focusedRowIDNumber As Integer, ensureFocusedRowVisible As Boolean)
         ' Results from an older load (an outdated version) or for a closing form are ignored.
         If IsDisposed OrElse Disposing OrElse requestVersion <> _qaidQuickLoadVersion Then Return
-        SilaQaidQuickGridDiagnostics.Write("LOAD_FAILED", Guid.NewGuid(), requestedQaidID, 0L, _qaidQuickState.State, "LOAD_FAILED", 0L)
+        VelratoQaidQuickGridDiagnostics.Write("LOAD_FAILED", Guid.NewGuid(), requestedQaidID, 0L, _qaidQuickState.State, "LOAD_FAILED", 0L)
         _qaidQuickLoading = False
         _qaidQuickLoadFailed = True
         ' An empty book is bound so the grid shows no partial lines after a failed load.
-        _qaidQuickBook = New SilaQaidLineBook()
+        _qaidQuickBook = New VelratoQaidLineBook()
         GridControl1.DataSource = _qaidQuickBook.Lines
         QaidQuickRefreshTotals()
         QaidQuickApplyModeLayout()

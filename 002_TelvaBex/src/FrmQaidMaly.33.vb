@@ -32,7 +32,7 @@ Partial Public Class FrmQaidMaly
         Try
             ' The path returned by ExportJournal replaces the chosen one, so the history entry and
             ' the report use the file that was actually written.
-            target = SilaDocumentExchange.ExportJournal(OBJ.SQLconn.ConnectionString,
+            target = VelratoDocumentExchange.ExportJournal(OBJ.SQLconn.ConnectionString,
                                    CLng(OBJ.ToDec(QaidID.Text, Nothing)),
                                    target)
             SetUserHistory(0, 0, "تصدير إلى سيلا", "تصدير [ قيد " &
@@ -323,7 +323,7 @@ Partial Public Class FrmQaidMaly
             Try
                 _qaidQuickFirstLineCommitter =
                     New SilaQaidFirstLineCommitService(
-                        SilaFinancialStatementsSchemaService.ResolveConnectionString(Nothing))
+                        VelratoFinancialStatementsSchemaService.ResolveConnectionString(Nothing))
             Catch
                 errorText = "تعذر تجهيز خدمة حفظ القيد."
                 Return False
@@ -436,7 +436,7 @@ Partial Public Class FrmQaidMaly
                 End If
             End If
 
-            Using conn As New SqlConnection(SilaFinancialStatementsSchemaService.ResolveConnectionString(Nothing))
+            Using conn As New SqlConnection(VelratoFinancialStatementsSchemaService.ResolveConnectionString(Nothing))
                 conn.Open()
                 ' The UPDATE runs through sp_executesql only when the ReminderTime column exists.
                 ' Put inline, the UPDATE would fail at compile time on a database without that

@@ -40,7 +40,7 @@ Partial Public Class FrmQaidMaly
             QaidUserCanEditMovement())
         Dim branchCalmNote As String =
             If(VelratoBranchMode.IsBranchDatabase,
-               VelratoBranchMode.SeededNote(VelratoBranchHeader.Journal, TelvaBexModule.OBJ.ToDec(QaidID.Text, Nothing), 0),
+               VelratoBranchMode.SeededNote(SilaBranchHeader.Journal, TelvaBexModule.OBJ.ToDec(QaidID.Text, Nothing), 0),
                String.Empty)
 
         ' On a branch database a non-empty seeded note forces read-only, whatever mode the

@@ -148,7 +148,7 @@ Partial Public Class FrmQaidMaly
         End If
 
         If ex IsNot Nothing Then
-            SilaFailureDiagnostics.Capture(ex, "FrmQaidMaly.LoadLines", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "FrmQaidMaly.LoadLines", "", Nothing)
             ' Nothing after the publish call needs the UI context.
             Await QaidQuickPublishOnUiAsync(Sub() QaidQuickShowLoadFailed(loadVersion, qaidNumber, focusedRowIDNumber, ensureFocusedRowVisible)).ConfigureAwait(False)
             Return

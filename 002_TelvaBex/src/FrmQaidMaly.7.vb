@@ -199,7 +199,7 @@ Partial Public Class FrmQaidMaly
             ' message instead of its text.
             If errorText.Trim = "" Then
                 If Not IsNothing(ERR) AndAlso ERR.Trim <> "" Then
-                    SilaFailureDiagnostics.Capture(New InvalidOperationException(ERR), "FrmQaidMaly.QaidGridTrySaveRow", "", Nothing)
+                    VelratoFailureDiagnostics.Capture(New InvalidOperationException(ERR), "FrmQaidMaly.QaidGridTrySaveRow", "", Nothing)
                     errorText = "تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة."
                 Else
                     errorText = "لم يتم حفظ بند القيد، الرجاء التأكد من بيانات الصف"

@@ -42,7 +42,7 @@ Partial Public Class FrmQaidMaly
 
             ' Blocks a second lookup from opening while one is running. Complete sits in Finally
             ' so a failing picker cannot leave the state stuck.
-            If Not _qaidQuickState.TryBegin(SilaQaidEntryState.LookupOpen) Then Return
+            If Not _qaidQuickState.TryBegin(VelratoQaidEntryState.LookupOpen) Then Return
 
             ' Keep the key rather than the object. After the dialogs the line is fetched again
             ' from the book, and the method stops if it is gone.
@@ -266,7 +266,7 @@ Partial Public Class FrmQaidMaly
 
             ' Runs even after a cancelled pick, so amounts are re-normalized against the current
             ' rate either way.
-            SilaQaidLineValidator.Normalize(line, QaidQuickValidationContext())
+            VelratoQaidLineValidator.Normalize(line, QaidQuickValidationContext())
         End Sub
 
         Private Sub QaidQuickSelectWorkOrder(line As VelratoQaidLineDraft)
@@ -426,7 +426,7 @@ Partial Public Class FrmQaidMaly
                 line.Currda = 0D
             End If
 
-            SilaQaidLineValidator.Normalize(line, QaidQuickValidationContext())
+            VelratoQaidLineValidator.Normalize(line, QaidQuickValidationContext())
             QaidQuickRefreshTotals()
             ' Focus falls back to the first amount column when no column was focused.
             QaidQuickFocusLine(line, If(column, colCurrma), True)

@@ -87,12 +87,12 @@ Public Class FrmQuery
             Dim preBackup As Func(Of Boolean) = Nothing
             ' When automatic backup is disabled, preBackup stays Nothing and the command runs with
             ' no backup and no warning.
-            If SilaBackupFolderService.IsAutomaticBackupDisabled() = False Then
+            If VelratoBackupFolderService.IsAutomaticBackupDisabled() = False Then
                 Dim BackupFile As String = ""
                 Dim BackupError As String = ""
                 ' The lambda delays the backup so it runs inside ExecuteWithOptionalBackup,
                 ' immediately before the command.
-                preBackup = Function() SilaBackupFolderService.CreateDatabaseBackup("BeforeQuery_", BackupFile, BackupError, Nothing, False)
+                preBackup = Function() VelratoBackupFolderService.CreateDatabaseBackup("BeforeQuery_", BackupFile, BackupError, Nothing, False)
             End If
 
             ERR = ExecuteWithOptionalBackup(preBackup, Function() OBJ.SqlCommand(Query, False), backupFailed)
@@ -192,7 +192,7 @@ Public Class FrmQuery
         LINK.Component = GridControl1
         SilaGridPrint.PrepareRightToLeft(LINK)
         LINK.RightToLeftLayout = True
-        SilaReportFrame.Apply(LINK, BuildPrintFrame())
+        VelratoReportFrame.Apply(LINK, BuildPrintFrame())
         PS.ExportOptions.PrintPreview.DefaultFileName = "تقرير نافذة الاستعلام"
         FrmReport.docViewer.DocumentSource = LINK
         FrmReport.docViewer.Refresh()

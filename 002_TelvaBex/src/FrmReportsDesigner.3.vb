@@ -87,7 +87,7 @@ Partial Public Class FrmReportsDesigner
     End Sub
     Private Sub BarFieldGuideScreen_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarFieldGuideScreen.ItemClick
         Dim dlg As Form = New FrmReportFieldGuide(RptName)
-        SilaFormPlacement.CenterOnOwner(dlg, Me, False)
+        VelratoFormPlacement.CenterOnOwner(dlg, Me, False)
         dlg.Show(Me)
     End Sub
     Private Sub ReattachDesignSource(report As XtraReport)

@@ -333,7 +333,7 @@ Public Class FrmRfqCompare
         Using frm As New FrmSearchTree
             frm.SubLedgerRole = VelratoSubLedgerPickRole.Party
             frm.SubLedgerTypeHint = "Supplier"
-            frm.AllowParties = SilaPartyLinkService.Active()
+            frm.AllowParties = VelratoPartyLinkService.Active()
             frm.Text = "اختيار مورد"
             frm.Height = 460
             frm.UseDocumentCardRoots(roots)
@@ -346,8 +346,8 @@ Public Class FrmRfqCompare
             ' When no account was picked directly but a party and its control account were, the
             ' party's posting account is resolved and used.
             If id = 0 AndAlso frm.SelectedPartyID > 0 AndAlso frm.SelectedControlTreeID > 0 Then
-                id = SilaPartyLinkService.ResolvePostingAccount(OBJ.SQLconn.ConnectionString, frm.SelectedPartyID, frm.SelectedControlTreeID, "Supplier", SilaPartyLinkService.CurrentUserNumber())
-                If id > 0 Then treeName = SilaPartyLinkService.AccountDisplayName(OBJ.SQLconn.ConnectionString, id, treeName)
+                id = VelratoPartyLinkService.ResolvePostingAccount(OBJ.SQLconn.ConnectionString, frm.SelectedPartyID, frm.SelectedControlTreeID, "Supplier", VelratoPartyLinkService.CurrentUserNumber())
+                If id > 0 Then treeName = VelratoPartyLinkService.AccountDisplayName(OBJ.SQLconn.ConnectionString, id, treeName)
             End If
             If id <= 0 Then Return Nothing
             ' The name is trimmed, and a missing name becomes an empty string.
@@ -505,8 +505,8 @@ Public Class FrmRfqCompare
         Try
             Using con As New SqlConnection(OBJ.SQLconn.ConnectionString)
                 con.Open()
-                orderBooks = SilaOrderDocumentFactory.TargetBooks(con, Nothing, 18, Actor, Nothing,
-                    SilaBranchScope.BookCondition("BranchID"))
+                orderBooks = VelratoOrderDocumentFactory.TargetBooks(con, Nothing, 18, Actor, Nothing,
+                    VelratoBranchScope.BookCondition("BranchID"))
             End Using
         Catch ex As Exception
             FrmSilaErrorDetails.ShowFailure("تعذر قراءة دفاتر أوامر الشراء.", ex, "FrmRfqCompare.Generate", Me, "", "")
@@ -597,10 +597,10 @@ Public Class FrmRfqCompare
         Dim supplierId As Long = CLng(row("SupplierTreeID"))
         Dim supplierName As String = CStr(row("SupplierName"))
         Try
-            Dim header As SilaRfqPrintService.RequestHeader
+            Dim header As VelratoRfqPrintService.RequestHeader
             Using con As New SqlConnection(OBJ.SQLconn.ConnectionString)
                 con.Open()
-                header = SilaRfqPrintService.LoadHeader(con, Nothing, _sheetId, _fatoraId)
+                header = VelratoRfqPrintService.LoadHeader(con, Nothing, _sheetId, _fatoraId)
             End Using
             ' The supplier's current payment terms, read off the supplier grid,
             ' go on the printed note.
@@ -609,15 +609,15 @@ Public Class FrmRfqCompare
             If terms <> String.Empty Then
                 header.Note = "شروط الدفع المقترحة: " & terms
             End If
-            Dim report = SilaRfqPrintService.BuildReport(_lines, header, supplierName,
-                SilaRfqPrintService.CompanyRow(header.BranchID, OBJ.SQLconn.ConnectionString))
+            Dim report = VelratoRfqPrintService.BuildReport(_lines, header, supplierName,
+                VelratoRfqPrintService.CompanyRow(header.BranchID, OBJ.SQLconn.ConnectionString))
             report.CreateDocument()
             Using frm As New FrmReport
                 frm.docViewer.DocumentSource = report
                 frm.DocumentTitel = "طلب عرض أسعار - " & supplierName
                 frm.DocumentNo = header.DocumentNo
                 frm.HesabNum = supplierId.ToString(CultureInfo.InvariantCulture)
-                SilaFormPlacement.CenterOnOwner(frm, Me, False)
+                VelratoFormPlacement.CenterOnOwner(frm, Me, False)
                 frm.ShowDialog(Me)
             End Using
             SetUserHistory(_sheetId, _fatoraId, "طباعة طلب عرض",
@@ -674,8 +674,8 @@ Public Class FrmRfqCompare
         ' A price is highlighted only when at least two suppliers priced the line; every price
         ' equal to the minimum is highlighted.
         If quotedPrices.Count > 1 AndAlso CDec(row(e.Column.FieldName)) = quotedPrices.Min() Then
-            e.Appearance.BackColor = SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor, SilaWorkspaceThemeHelper.SuccessColor, 0.25F)
-            e.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetTextColor(e.Appearance.BackColor)
+            e.Appearance.BackColor = VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, VelratoWorkspaceThemeHelper.SuccessColor, 0.25F)
+            e.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetTextColor(e.Appearance.BackColor)
         End If
     End Sub
 
@@ -691,8 +691,8 @@ Public Class FrmRfqCompare
         ' At least two suppliers must have lead days; ties for the shortest lead are all
         ' highlighted.
         If leads.Count > 1 AndAlso CInt(row("LeadDays")) = leads.Min() Then
-            e.Appearance.BackColor = SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor, SilaWorkspaceThemeHelper.SuccessColor, 0.25F)
-            e.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetTextColor(e.Appearance.BackColor)
+            e.Appearance.BackColor = VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, VelratoWorkspaceThemeHelper.SuccessColor, 0.25F)
+            e.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetTextColor(e.Appearance.BackColor)
         End If
     End Sub
 

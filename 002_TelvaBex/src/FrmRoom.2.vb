@@ -323,7 +323,7 @@ Partial Public Class FrmRoom
         PrintSystem.Links.Add(PrintLink)
 
         PrintLink.Component = GridControl1
-        VelratoGridPrint.PrepareRightToLeft(PrintLink)
+        SilaGridPrint.PrepareRightToLeft(PrintLink)
         PrintLink.RightToLeftLayout = True
         VelratoReportFrame.Apply(PrintLink, BuildPrintFrame())
 

@@ -42,31 +42,31 @@ Partial Public Class FrmRoom
             ' the third test, not at the later single-text tests.
             If Status.Contains("خـروج") AndAlso Status.Contains("حجز مبدئي") Then
                 e.Appearance.BackColor = Color.FromArgb(150, Color.SteelBlue)
-                SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+                VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
             ElseIf Status.Contains(RoomStatus.Properties.Items.Item(2)) Then
                 e.Appearance.BackColor = Color.FromArgb(150, Color.LightSkyBlue)
-                SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+                VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
             ElseIf Status.Contains("دخـول") AndAlso Status.Contains("خـروج") Then
                 e.Appearance.BackColor = Color.FromArgb(150, Color.Orange)
-                SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+                VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
             ElseIf Status.Contains(RoomStatus.Properties.Items.Item(3)) Then
                 e.Appearance.BackColor = Color.FromArgb(150, Color.MediumSeaGreen)
-                SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+                VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
             ElseIf Status.Contains("دخـول") Then
                 e.Appearance.BackColor = Color.FromArgb(150, Color.LightSeaGreen)
-                SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+                VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
             ElseIf Status.Contains("خـروج") Then
                 e.Appearance.BackColor = Color.FromArgb(150, Color.LightCoral)
-                SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+                VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
             ElseIf Status.Contains(RoomStatus.Properties.Items.Item(4)) Then
                 e.Appearance.BackColor = Color.FromArgb(150, Color.LightGray)
-                SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+                VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
             ElseIf Status.Contains(RoomStatus.Properties.Items.Item(5)) Then
                 e.Appearance.BackColor = Color.FromArgb(150, Color.Gray)
-                SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+                VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
             ElseIf Status.Contains(RoomStatus.Properties.Items.Item(6)) Then
                 e.Appearance.BackColor = Color.FromArgb(150, Color.Red)
-                SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+                VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
             Else
                 ' Empty rooms keep their default background. BackColor2 is set to match it so no
                 ' second colour applies.
@@ -163,7 +163,7 @@ ORDER BY ItemID;
         Dim FillVersion = _fillGridVersion
         Dim DT As DataTable
         Try
-            DT = Await SilaReadOnlyDataLoader.ExecuteBusinessDataTableAsync(RoomSql, 60, CancellationToken.None)
+            DT = Await VelratoReadOnlyDataLoader.ExecuteBusinessDataTableAsync(RoomSql, 60, CancellationToken.None)
         Catch ex As Exception
             ' The form may have closed during the await, so no error is shown for it.
             If IsDisposed Then

@@ -116,8 +116,8 @@ Partial Public Class FrmRoomHajeHaraka
         ' In a restricted session, any document classified above the current clearance shows only
         ' the item 3 text, without the guest name. It is placed before the other WHENs so it
         ' always takes priority.
-        State = If(VelratoDocumentClassification.IsRestrictedSession(),
-               "WHEN ISNULL(F.DocumentClassification,0)>" & CInt(VelratoDocumentClassification.CurrentClearance()).ToString(Globalization.CultureInfo.InvariantCulture) & " THEN N'" & RoomStatus.Properties.Items(3).ToString.Replace("'", "''") & "' ",
+        State = If(SilaDocumentClassification.IsRestrictedSession(),
+               "WHEN ISNULL(F.DocumentClassification,0)>" & CInt(SilaDocumentClassification.CurrentClearance()).ToString(Globalization.CultureInfo.InvariantCulture) & " THEN N'" & RoomStatus.Properties.Items(3).ToString.Replace("'", "''") & "' ",
                "")
         ' The recursive Days CTE yields at most 31 rows, within SQL Server's default recursion
         ' limit. BETWEEN includes both ends, so the check-in and check-out days both appear.
@@ -357,7 +357,7 @@ ORDER BY ItemID;
         Dim link As New DevExpress.XtraPrinting.PrintableComponentLink(ps)
         ps.Links.Add(link)
         link.Component = GridControl1
-        VelratoGridPrint.PrepareRightToLeft(link)
+        SilaGridPrint.PrepareRightToLeft(link)
         link.RightToLeftLayout = True
         VelratoReportFrame.Apply(link, BuildPrintFrame(company))
         ps.ExportOptions.PrintPreview.DefaultFileName = "تقرير حركة الغرف"

@@ -59,7 +59,7 @@ Partial Public Class FrmRoomHajeHaraka
                           "WHERE Del <> 1 AND DocumentWait <> 1 AND RoomID=@RoomID " &
                           "AND @TargetDate BETWEEN CheckInDate AND CheckOutDate"
 
-                    Using sql As New SqlConnection(SilaDocumentClassificationRuntime.DisplaySource(OBJ.SQLconn.ConnectionString))
+                    Using sql As New SqlConnection(VelratoDocumentClassificationRuntime.DisplaySource(OBJ.SQLconn.ConnectionString))
                         Using cmd As New SqlCommand(sss, sql)
                             cmd.Parameters.AddWithValue("@RoomID", cellValue)
                             ' 5. إضافة التاريخ بالمعامل الصحيح

@@ -232,8 +232,8 @@ Public Class FrmSadad
     Private Sub TreeName_Card_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles TreeName_Card.ButtonClick
 
         ' A delete press is marked so that TreeName_Card_Click skips the Click that follows it.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeName_Card_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -272,7 +272,7 @@ Public Class FrmSadad
     End Sub
 
     Private Sub TreeName_Card_Click(sender As Object, e As EventArgs) Handles TreeName_Card.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If TreeName_Card.Properties.TextEditStyle <> TextEditStyles.Standard Then TreeName_Card_ButtonClick(Nothing, Nothing)
     End Sub
 

@@ -148,7 +148,7 @@ Partial Public Class FrmScanner
                            End Sub)
             audioAllowed = True
         Catch ex As Exception
-            BtnRecordAudio.ToolTip = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmScanner.CheckAudioAvailabilityAsync", ex.Message)
+            BtnRecordAudio.ToolTip = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmScanner.CheckAudioAvailabilityAsync", ex.Message)
         End Try
         ' The form may have been closed during the await.
         If Not IsDisposed Then BtnRecordAudio.Visible = audioAllowed AndAlso Not centerPreviewOnly

@@ -31,7 +31,7 @@ Partial Public Class FrmScanner
 
         ' Without a prompt, audio files the player supports are not prepared and every other file
         ' is.
-        If VelratoArchivePreparePolicy.Automatic() Then
+        If SilaArchivePreparePolicy.Automatic() Then
             For Each file In pendingContent
                 file.PrepareContent = Not VelratoArchiveAudioPlayer.Supports(file.FileName)
                 file.PreparationChosen = True
@@ -44,8 +44,8 @@ Partial Public Class FrmScanner
             Function() As Boolean
                 ' Uses the configured center store when there is one, otherwise a new store. The
                 ' connection is opened only when the dialog calls this check.
-                Using connection = If(centerStore, VelratoArchiveCenterRuntime.CreateStore()).OpenConnection()
-                    Return VelratoArchiveCenterSchema.FullTextAvailable(connection)
+                Using connection = If(centerStore, SilaArchiveCenterRuntime.CreateStore()).OpenConnection()
+                    Return SilaArchiveCenterSchema.FullTextAvailable(connection)
                 End Using
             End Function)
             ' Cancelling still marks each file as decided, with no preparation, so the same files
@@ -85,7 +85,7 @@ Partial Public Class FrmScanner
         ' The source key is adopted only when it matches a registered definition, ignoring case;
         ' otherwise ArchiveSourceKey keeps its earlier value.
         If reference.Storage = SilaArchiveStorageKind.General AndAlso
-           VelratoArchiveSourceRegistry.Definitions().Any(Function(item) String.Equals(item.Key, reference.SourceKey, StringComparison.OrdinalIgnoreCase)) Then
+           SilaArchiveSourceRegistry.Definitions().Any(Function(item) String.Equals(item.Key, reference.SourceKey, StringComparison.OrdinalIgnoreCase)) Then
             ArchiveSourceKey = reference.SourceKey
         End If
 

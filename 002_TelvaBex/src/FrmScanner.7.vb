@@ -360,7 +360,7 @@ Partial Public Class FrmScanner
     Private Sub DisposeArchive()
         ' Guarded so repeated calls release resources only once.
         If disposedArchive Then Return
-        RemoveHandler SilaDocumentClassificationRuntime.AccessInvalidated, AddressOf ClassificationAccessInvalidated
+        RemoveHandler VelratoDocumentClassificationRuntime.AccessInvalidated, AddressOf ClassificationAccessInvalidated
         workspaceClickTimer.Stop()
         workspaceClickTimer.Dispose()
         DisposeFolderThumbnails()

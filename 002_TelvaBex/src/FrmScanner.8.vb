@@ -61,7 +61,7 @@ Partial Public Class FrmScanner
             Return
         End If
         RememberFolderPosition()
-        selectedGroup = SilaArchiveGroups.Normalize(item.Entry.FileGroup)
+        selectedGroup = VelratoArchiveGroups.Normalize(item.Entry.FileGroup)
         Await PreviewAsync(item.Entry)
         If expanded AndAlso Not previewFullscreen Then FullscreenClicked(Nothing, EventArgs.Empty)
     End Sub

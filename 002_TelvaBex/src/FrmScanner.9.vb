@@ -29,7 +29,7 @@ Partial Public Class FrmScanner
             ' With reviewReady False, the load and save handlers exit at once, so the panel only
             ' shows the failure.
             reviewReady = False
-            ArchiveStatus.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmScanner.PrepareReviewAsync", "الأصول متاحة؛ تعذر تجهيز الملاحظات والإصدارات: " & ex.Message)
+            ArchiveStatus.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmScanner.PrepareReviewAsync", "الأصول متاحة؛ تعذر تجهيز الملاحظات والإصدارات: " & ex.Message)
             ReviewTitle.Text = ArchiveStatus.Text
             ReviewPanel.Visible = True
             NoteSave.Enabled = False
@@ -89,7 +89,7 @@ Partial Public Class FrmScanner
             If serviceArchiveEnabled AndAlso scopedService.IsReadOnly Then ReviewTitle.Text &= " — تعقيب إضافي على خدمة " & If(scopedService.Status = "Completed", "مكتملة", "ملغاة")
             NoteSave.Enabled = True
         Catch ex As Exception
-            ArchiveStatus.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmScanner.LoadReviewAsync", "تعذر تحميل الملاحظات: " & ex.Message)
+            ArchiveStatus.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmScanner.LoadReviewAsync", "تعذر تحميل الملاحظات: " & ex.Message)
         End Try
     End Function
 

@@ -207,7 +207,7 @@ Public Class FrmSearch
 
         ' Attaching only once keeps a second Load from adding the handlers twice.
         If Not _searchTypingAttached Then
-            VelratoSearchTyping.AttachFindPanel(GridView1)
+            SilaSearchTyping.AttachFindPanel(GridView1)
             _searchTypingAttached = True
         End If
 

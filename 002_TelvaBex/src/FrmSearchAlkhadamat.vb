@@ -194,8 +194,8 @@ Public Class FrmSearchAlkhadamat
     Private Sub EiadaTypeName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles EiadaTypeName.ButtonClick
         ' The delete button is marked so the Click that follows is consumed and does not reopen
         ' the picker.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             EiadaTypeName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -219,7 +219,7 @@ Public Class FrmSearchAlkhadamat
         End If
     End Sub
     Private Sub EiadaTypeName_Click(sender As Object, e As EventArgs) Handles EiadaTypeName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If EiadaTypeName.Properties.TextEditStyle <> 0 Then EiadaTypeName_ButtonClick(Nothing, Nothing)
     End Sub
     Private Sub EiadaTypeNo_TextChanged(sender As Object, e As EventArgs) Handles EiadaTypeNo.TextChanged
@@ -230,8 +230,8 @@ Public Class FrmSearchAlkhadamat
     End Sub
 
     Private Sub EiadaName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles EiadaName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             EiadaName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -270,7 +270,7 @@ Public Class FrmSearchAlkhadamat
         End If
     End Sub
     Private Sub EiadaName_Click(sender As Object, e As EventArgs) Handles EiadaName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If EiadaName.Properties.TextEditStyle <> 0 Then EiadaName_ButtonClick(Nothing, Nothing)
     End Sub
     Private Sub EiadaNo_TextChanged(sender As Object, e As EventArgs) Handles EiadaNo.TextChanged
@@ -321,8 +321,8 @@ Public Class FrmSearchAlkhadamat
             Return
         End If
 
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             DocName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -371,7 +371,7 @@ Public Class FrmSearchAlkhadamat
         End If
     End Sub
     Private Sub DocName_Click(sender As Object, e As EventArgs) Handles DocName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If DocName.Properties.TextEditStyle <> 0 Then DocName_ButtonClick(Nothing, Nothing)
     End Sub
 

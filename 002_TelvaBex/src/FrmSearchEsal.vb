@@ -236,7 +236,7 @@ Public Class FrmSearchEsal
     ''' appended after an existing condition, so each part starts with " AND".
     ''' </summary>
     Private Function GetWorkspaceSheetSecurityFilter() As String
-        Dim sql = SilaBranchScope.ViewBookCondition("BranchID")
+        Dim sql = VelratoBranchScope.ViewBookCondition("BranchID")
         If OBJ.ToDec(User, Nothing) = 0 Then Return sql
         Return " AND SheetID IN (SELECT SheetID FROM TblGroupAndSheet WHERE GroupNo=(SELECT GroupNo FROM TblUser WHERE UserNo=" & User & "))" & sql
     End Function
@@ -413,7 +413,7 @@ Public Class FrmSearchEsal
                     Dim costCenterId As Long = SilaBranchSession.UserCostCentreFilter()
                     Dim costCenterKey As String = "Static.TreeCostName|" & costCenterId
                     Dim costCenterSql As String = "SELECT TreeCostName FROM TblTreeCost WHERE TreeCostID=" & costCenterId
-                    Me.TreeCostName.Text = Convert.ToString(SilaReadOnlyDataLoader.GetCachedScalar(costCenterKey, costCenterSql, 30))
+                    Me.TreeCostName.Text = Convert.ToString(VelratoReadOnlyDataLoader.GetCachedScalar(costCenterKey, costCenterSql, 30))
                 End If
             End If
             ' Without access to cost centres, or when ChangeTreeCost is 0, the session cost centre
@@ -525,8 +525,8 @@ Public Class FrmSearchEsal
     End Sub
 
     Private Sub TreeCostName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles TreeCostName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ' The mark stops the Click that follows from also opening the picker; Click consumes
             ' it.
             TreeCostName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
@@ -568,7 +568,7 @@ Public Class FrmSearchEsal
         End If
     End Sub
     Private Sub TreeCostName_Click(sender As Object, e As EventArgs) Handles TreeCostName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) OrElse Me.TreeCostName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then Return
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) OrElse Me.TreeCostName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then Return
         TreeCostName_ButtonClick(Nothing, Nothing)
     End Sub
 
@@ -699,8 +699,8 @@ Public Class FrmSearchEsal
         TreeCostFilter += SilaDimensionTags.ProjectCondition("a.ProjectID", Me.ProjectID.Text)
         ' The session branch scope always applies; the next line adds the optional branch chosen
         ' on screen.
-        TreeCostFilter += SilaBranchScope.DocumentCondition("a.BranchID")  ' فلتر الفرع على وثيقة الستند
-        TreeCostFilter += SilaBranchScope.ReportFilter("a.BranchID", Me.BranchID.Text)  ' فلتر اختياري للفرع في الشاشة
+        TreeCostFilter += VelratoBranchScope.DocumentCondition("a.BranchID")  ' فلتر الفرع على وثيقة الستند
+        TreeCostFilter += VelratoBranchScope.ReportFilter("a.BranchID", Me.BranchID.Text)  ' فلتر اختياري للفرع في الشاشة
 
         If Me.EsalSaarchType.SelectedIndex = 0 Then
             TreeCostFilter = TreeCostFilter + " AND a.SaveUser=" & User
@@ -738,7 +738,7 @@ Public Class FrmSearchEsal
         Dim ct = _fillGridCTS.Token
 
         Try
-            Dim dt As DataTable = Await SilaReadOnlyDataLoader.ExecuteDataTableAsync(sql, 30, ct)
+            Dim dt As DataTable = Await VelratoReadOnlyDataLoader.ExecuteDataTableAsync(sql, 30, ct)
             If ct.IsCancellationRequested OrElse requestVersionNow <> _fillGridRequestVersion OrElse IsDisposed Then Exit Sub
             ' While the table is bound, _isBindingGrid makes the editor change handlers skip
             ' FillGrid, so binding cannot start another load.

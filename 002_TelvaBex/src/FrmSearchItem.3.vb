@@ -17,7 +17,7 @@ Partial Public Class FrmSearchItem
     Friend Property BalanceStoreID As Long
 
     Private Sub InitializeStockLookup()
-        _stockLookupScope = VelratoInventoryStockLookup.Capture(CLng(OBJ.ToDec(StoreID.Text, Nothing)))
+        _stockLookupScope = SilaInventoryStockLookup.Capture(CLng(OBJ.ToDec(StoreID.Text, Nothing)))
         Me.BalanceStoreID = _stockLookupScope.WorkStoreID
         _workStoreName = StoreName.Text
         StoreName.Enabled = _stockLookupScope.CanViewAllStores

@@ -363,7 +363,7 @@ Partial Public Class FrmSearchItem
     Private Sub StoreName_Click(sender As Object, e As EventArgs) Handles StoreName.Click
         ' The click that belongs to the delete button is consumed first, so it does not also open
         ' the picker.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         ' With a standard text style the user types into the box, so a click does not open the
         ' picker.
         If StoreName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then

@@ -25,14 +25,14 @@ Partial Public Class FrmSearchItem
             Dim SheetName As String = ""
             Dim TblSheet As New DataTable
 
-            Dim Where As String = SilaBranchScope.BookCondition("BranchID")
+            Dim Where As String = VelratoBranchScope.BookCondition("BranchID")
             ' A non-zero user only sees books granted to their group in TblGroupAndSheet.
             If OBJ.ToDec(User, Nothing) <> 0 Then
                 Where &= " AND SheetID IN (SELECT SheetID FROM TblGroupAndSheet WHERE GroupNo=(SELECT GroupNo FROM TblUser WHERE UserNo=" & User & "))"
             End If
             ' The cache key carries both the document type and the branch and group filter, so
             ' users with different filters never share a cached book list.
-            TblSheet = SilaReadOnlyDataLoader.GetCachedDataTable("TblSheet.DocumentType|" & DocumentType & "|" & Where,
+            TblSheet = VelratoReadOnlyDataLoader.GetCachedDataTable("TblSheet.DocumentType|" & DocumentType & "|" & Where,
                                                                  "SELECT * FROM TblSheet WHERE Del<>1 AND DocumentType=" & DocumentType & Where, 30)
             If IsNothing(TblSheet) OrElse TblSheet.Rows.Count = 0 Then
                 XtraMessageBox.Show("لا يـوجد دفـاتر لإختيـارها, يجـب إنشاء دفاتـر أولا", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -43,7 +43,7 @@ Partial Public Class FrmSearchItem
             If CountSheetsRows > 1 Then ' there are more than one book so user must select one
                 Using GetSheet As New FrmSearch
                     GetSheet.Query = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5 FROM TblSheet" &
-                        " WHERE Del<>1 AND DocumentType=" & DocumentType & Where & SilaInvoiceStartupCache.BookOrderBy("BranchID", "SheetID")
+                        " WHERE Del<>1 AND DocumentType=" & DocumentType & Where & VelratoInvoiceStartupCache.BookOrderBy("BranchID", "SheetID")
 
                     GetSheet.GridView1.Columns.ColumnByName("colName").Caption = "اسـم الدفتر"
                     GetSheet.Height = 400
@@ -57,7 +57,7 @@ Partial Public Class FrmSearchItem
                 End Using
                 ' The chosen book is re-read so that TblSheet.Rows(0) below is that book rather
                 ' than the first row of the full list.
-                TblSheet = SilaReadOnlyDataLoader.GetCachedDataTable("TblSheet.SheetID|" & SheetID,
+                TblSheet = VelratoReadOnlyDataLoader.GetCachedDataTable("TblSheet.SheetID|" & SheetID,
                                                                      "SELECT * FROM TblSheet WHERE Del<>1 AND SheetID=" & SheetID, 30)
                 If IsNothing(TblSheet) OrElse TblSheet.Rows.Count = 0 Then
                     XtraMessageBox.Show("يجـب إختـيار دفـتـر أولا", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)

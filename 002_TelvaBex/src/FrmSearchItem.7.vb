@@ -41,7 +41,7 @@ Partial Public Class FrmSearchItem
 
                     FrmQuick.TempBarcode = itemBC
                     Dim Mytitle As String = ""
-                    Dim rTable As DataTable = SilaReadOnlyDataLoader.ExecuteDataTable("SELECT * FROM TblInfo", 30)
+                    Dim rTable As DataTable = VelratoReadOnlyDataLoader.ExecuteDataTable("SELECT * FROM TblInfo", 30)
                     If IsNothing(rTable) = False Then
                         If rTable.Rows.Count > 0 Then Mytitle = rTable.Rows(0).Item("Titel").ToString
                     End If
@@ -182,7 +182,7 @@ Partial Public Class FrmSearchItem
             End If
 
             ' Runs last so the theme helper works on the final row colors.
-            SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+            VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
         End If
     End Sub
 
@@ -283,7 +283,7 @@ Partial Public Class FrmSearchItem
     Private Async Function LoadTblItemColumnNamesAsync(ByVal cancellationToken As System.Threading.CancellationToken) As System.Threading.Tasks.Task
         ' TOP(0) returns no rows, only the TblItem column list. The result is cached under a fixed
         ' key, so repeated loads reuse the same schema.
-        Dim schemaTable As DataTable = Await SilaReadOnlyDataLoader.GetCachedDataTableAsync("Static.TblItem.Schema", "SELECT TOP(0) * FROM TblItem", 30, cancellationToken).ConfigureAwait(False)
+        Dim schemaTable As DataTable = Await VelratoReadOnlyDataLoader.GetCachedDataTableAsync("Static.TblItem.Schema", "SELECT TOP(0) * FROM TblItem", 30, cancellationToken).ConfigureAwait(False)
         cancellationToken.ThrowIfCancellationRequested()
         ' Column lookups ignore case.
         Dim columnNames As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)

@@ -42,7 +42,7 @@ Partial Public Class FrmSearchItem
             Dim balanceStoreSnapshot As Long = BalanceStoreID
             Dim showItemImageInGrid As Boolean = GridView1.Columns.ColumnByName(colItemImage.Name).Visible
             Dim connectionStringSnapshot = TelvaBexModule.OBJ.SQLconn.ConnectionString
-            Dim scopeSignature = SilaWorkspaceAuthorizationService.CurrentScopeIdentity()
+            Dim scopeSignature = VelratoWorkspaceAuthorizationService.CurrentScopeIdentity()
             Dim allowFatoraItemGroupSheetSnapshot As Boolean = AllowFatoraItemGroupSheet
             Dim documentTypeSheetSnapshot As Long = DocumentType_Sheet
             ' ConfigureAwait(True) keeps the continuation on the UI thread, which the grid access
@@ -53,7 +53,7 @@ Partial Public Class FrmSearchItem
             ' result would belong to a different context, so it is dropped without touching the
             ' grids.
             If connectionStringSnapshot <> TelvaBexModule.OBJ.SQLconn.ConnectionString OrElse
-               scopeSignature <> SilaWorkspaceAuthorizationService.CurrentScopeIdentity() OrElse
+               scopeSignature <> VelratoWorkspaceAuthorizationService.CurrentScopeIdentity() OrElse
                Not StockLookupIsCurrent() OrElse stockLookupScope IsNot _stockLookupScope OrElse
                 balanceStoreSnapshot <> BalanceStoreID Then
                 Exit Function
@@ -90,7 +90,7 @@ Partial Public Class FrmSearchItem
             ' The preflight lists each object or column from the schema check that does not exist,
             ' and the factory builds the error from that list; its pairs must stay in step with
             ' the C01 to C30 columns above.
-            Dim dt = Await SilaReadOnlyDataLoader.ExecuteSessionPreflightDataTableAsync(
+            Dim dt = Await VelratoReadOnlyDataLoader.ExecuteSessionPreflightDataTableAsync(
                 "Validation.ItemSearch.Schema",
                 sqlFinalSearchQuery,
                 "SELECT DISTINCT r.ObjectName FROM (VALUES (N'TblItem',N'U',N'ItemID'),(N'TblItem',N'U',N'ItemCode'),(N'TblItem',N'U',N'ItemCategoryID'),(N'TblItem',N'U',N'ItemFilterGroupID'),(N'TblItem',N'U',N'ItemFilterClassificationID'),(N'TblItemCategory',N'U',N'CategoryID'),(N'TblItemCategory',N'U',N'CategoryCode'),(N'TblItemCategory',N'U',N'CategoryName'),(N'TblItemCategory',N'U',N'ParentCategoryID'),(N'TblItemCategory',N'U',N'IsActive'),(N'TblItemCategory',N'U',N'SortOrder'),(N'TblItemCategory',N'U',N'Del'),(N'ViewItemCategoryPath',N'V',N'CategoryID'),(N'ViewItemCategoryPath',N'V',N'FullPath'),(N'ViewItemCategoryClosure',N'V',N'AncestorCategoryID'),(N'ViewItemCategoryClosure',N'V',N'DescendantCategoryID'),(N'TblItemLegacyTaxonomy',N'U',N'ItemID'),(N'TblItemLegacyTaxonomy',N'U',N'LegacyGroupName'),(N'TblItemLegacyTaxonomy',N'U',N'LegacyClassificationName'),(N'TblItemFilterGroup',N'U',N'FilterGroupID'),(N'TblItemFilterGroup',N'U',N'GroupName'),(N'TblItemFilterGroup',N'U',N'Del'),(N'TblItemFilterClassification',N'U',N'FilterClassificationID'),(N'TblItemFilterClassification',N'U',N'FilterGroupID'),(N'TblItemFilterClassification',N'U',N'ClassificationName'),(N'TblItemFilterClassification',N'U',N'Del'),(N'TblItemCategoryAndSheet',N'U',N'ItemCategoryID'),(N'TblItemCategoryAndSheet',N'U',N'SheetID'),(N'ViewItemEffectiveSheetScope',N'V',N'SheetID'),(N'ViewItemEffectiveSheetScope',N'V',N'ItemID')) r(ObjectName,ObjectType,ColumnName) WHERE OBJECT_ID(N'dbo.'+r.ObjectName,r.ObjectType) IS NULL OR NOT EXISTS (SELECT 1 FROM sys.columns c WHERE c.object_id=OBJECT_ID(N'dbo.'+r.ObjectName,r.ObjectType) AND c.name=r.ColumnName)",
@@ -99,7 +99,7 @@ Partial Public Class FrmSearchItem
                 30,
                 ct).ConfigureAwait(True)
             If connectionStringSnapshot <> TelvaBexModule.OBJ.SQLconn.ConnectionString OrElse
-               scopeSignature <> SilaWorkspaceAuthorizationService.CurrentScopeIdentity() OrElse
+               scopeSignature <> VelratoWorkspaceAuthorizationService.CurrentScopeIdentity() OrElse
                Not StockLookupIsCurrent() OrElse stockLookupScope IsNot _stockLookupScope OrElse
                 balanceStoreSnapshot <> BalanceStoreID Then
                 Exit Function

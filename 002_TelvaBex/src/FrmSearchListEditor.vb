@@ -137,7 +137,7 @@ Public Class FrmSearchListEditor
     End Sub
 
     Private Sub View_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles View.KeyPress
-        VelratoSearchTyping.Redirect(View, SearchText, e)
+        SilaSearchTyping.Redirect(View, SearchText, e)
     End Sub
 
     Private Sub View_DoubleClick(ByVal sender As Object, ByVal e As EventArgs) Handles View.DoubleClick

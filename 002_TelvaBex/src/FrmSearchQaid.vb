@@ -164,8 +164,8 @@ Public Class FrmSearchQaid
     End Sub
 
     Private Sub TreeCostName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles TreeCostName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ' Delete is routed through the Delete key path, which clears both name and ID.
             ' Clearing the ID reloads the grid.
             TreeCostName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
@@ -202,7 +202,7 @@ Public Class FrmSearchQaid
 
     Private Sub TreeCostName_Click(sender As Object, e As EventArgs) Handles TreeCostName.Click
         ' A click that came from the delete button must not also open the picker.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If TreeCostName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then Exit Sub
 
         TreeCostName_ButtonClick(Nothing, Nothing)
@@ -273,7 +273,7 @@ Public Class FrmSearchQaid
             ' Both builders take the same arguments; IncludeDeletedDocuments only picks which one
             ' runs.
             Dim SqlStr As String = If(IncludeDeletedDocuments _
-                    , SilaQaidDocumentWorkflow.BuildDocumentSearchQuery(
+                    , VelratoQaidDocumentWorkflow.BuildDocumentSearchQuery(
                         OBJ.ToDec(DocumentType_Number, Nothing),
                         OBJ.ToDec(User, Nothing),
                         QaidSaarchType.SelectedIndex = 0,
@@ -284,7 +284,7 @@ Public Class FrmSearchQaid
                         SilaDimensionTags.ToId(ProjectID.Text),
                         SilaDimensionTags.ToId(BranchID.Text)
                     ),
-                    SilaQaidDocumentWorkflow.BuildSearchQuery(
+                    VelratoQaidDocumentWorkflow.BuildSearchQuery(
                         OBJ.ToDec(DocumentType_Number, Nothing),
                         OBJ.ToDec(User, Nothing),
                         QaidSaarchType.SelectedIndex = 0,
@@ -296,7 +296,7 @@ Public Class FrmSearchQaid
                         SilaDimensionTags.ToId(BranchID.Text)
                     ))
 
-            Dim data As DataTable = Await SilaReadOnlyDataLoader.ExecuteDataTableAsync(SqlStr, 30, ct)
+            Dim data As DataTable = Await VelratoReadOnlyDataLoader.ExecuteDataTableAsync(SqlStr, 30, ct)
 
             ' إذا تم استدعاء FillGrid مرة أخرى أثناء الانتظار أو الفورم أُغلق، نتجاهل هذه النتيجة.
             If ct.IsCancellationRequested OrElse requestVersion <> _fillGridRequestVersion OrElse Me.IsDisposed Then Exit Sub
@@ -318,7 +318,7 @@ Public Class FrmSearchQaid
         Catch ex As Exception
             ' A failure that follows a cancellation is the query being cut short, so no message is
             ' shown.
-            If ct.IsCancellationRequested OrElse SilaQaidDocumentWorkflow.IsCancellationError(ex) Then Exit Sub
+            If ct.IsCancellationRequested OrElse VelratoQaidDocumentWorkflow.IsCancellationError(ex) Then Exit Sub
             SilaQaidWorkflowDiagnostics.Write("SEARCH_FAILED", 0, "SEARCH_LOAD_EXCEPTION")
             DevExpress.XtraEditors.XtraMessageBox.Show(
                 "تعذر تحميل قائمة القيود الآن. الرجاء إعادة المحاولة.",

@@ -115,12 +115,12 @@ Public Class FrmSearchSick
         Dim PL As New DevExpress.XtraPrinting.PrintableComponentLink(PS)
         PS.Links.Add(PL)
         PL.Component = GridControl1
-        VelratoGridPrint.PrepareRightToLeft(PL)
+        SilaGridPrint.PrepareRightToLeft(PL)
         PL.RightToLeftLayout = True
 
         VelratoReportFrame.Apply(PL, BuildWaitListPrintFrame())
         PS.ExportOptions.PrintPreview.DefaultFileName = "قائمة الانتظار"
-        VelratoGridPrint.ShowInReportViewer(PL, "قائمة الانتظار")
+        SilaGridPrint.ShowInReportViewer(PL, "قائمة الانتظار")
 
         SetUserHistory(0, 0, "طباعة قائمة مرضى", "طباعة [ " & Me.Text & " ]  عند الساعة: " & Now() & " ")
     End Sub

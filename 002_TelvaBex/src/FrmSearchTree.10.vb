@@ -174,7 +174,7 @@ Partial Public Class FrmSearchTree
                 ' the result. A missing or non-positive "N" count also ends here silently.
                 If doesAccountExist.Rows.Count <> 1 OrElse TelvaBexModule.OBJ.ToDec(doesAccountExist.Rows(0)("N"), Nothing) <= 0 OrElse IsFormUnavailable() OrElse capturedBalanceVersion <> _searchBalanceVersion OrElse capturedUserNo <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() OrElse capturedBranchId <> TelvaBexModule.CurrentBranchID OrElse capturedPermissionIdentity <> VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity() OrElse Not String.Equals(capturedSource, VelratoReadOnlyDataLoader.CaptureCompanySource(), StringComparison.Ordinal) Then Exit Sub
             End Using
-            Dim availableCurrencies As DataTable = Await VelratoScopedAccountBalance.ReadCurrentCurrenciesAsync(capturedSource, treeID, TelvaBexModule.SysCurrID)
+            Dim availableCurrencies As DataTable = Await SilaScopedAccountBalance.ReadCurrentCurrenciesAsync(capturedSource, treeID, TelvaBexModule.SysCurrID)
             Using currenciesResult As DataTable = availableCurrencies
                 ' Same staleness check again, since the currency read awaited too.
                 If IsFormUnavailable() OrElse capturedBalanceVersion <> _searchBalanceVersion OrElse capturedUserNo <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() OrElse capturedBranchId <> TelvaBexModule.CurrentBranchID OrElse Not String.Equals(capturedSource, VelratoReadOnlyDataLoader.CaptureCompanySource(), StringComparison.Ordinal) OrElse capturedPermissionIdentity <> VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity() Then Exit Sub

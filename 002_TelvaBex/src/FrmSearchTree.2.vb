@@ -80,7 +80,7 @@ Partial Public Class FrmSearchTree
         ' This is a WinForms timer, so ticks run on the UI thread. It polls every 20 s when the
         ' memo switch is on and every 1 s otherwise.
         _searchBalanceTimer = New Windows.Forms.Timer() With {
-            .Interval = If(SilaStartupPerformanceSwitches.AccountSearchScopeMemo, 20000, 1000)
+            .Interval = If(VelratoStartupPerformanceSwitches.AccountSearchScopeMemo, 20000, 1000)
         }
         AddHandler _searchBalanceTimer.Tick, AddressOf SearchBalanceIdentityTick
         _searchBalanceTimer.Start()

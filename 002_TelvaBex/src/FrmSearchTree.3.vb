@@ -76,8 +76,8 @@ Partial Public Class FrmSearchTree
             Nothing,
             String.Join("|",
                 RememberStateKey,
-                SilaWorkspaceAuthorizationService.CurrentPermissionIdentity(),
-                SilaWorkspaceAuthorizationService.CurrentScopeIdentity(),
+                VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity(),
+                VelratoWorkspaceAuthorizationService.CurrentScopeIdentity(),
                 OBJ.SQLconn.ConnectionString,
                 CInt(SubLedgerRole).ToString(CultureInfo.InvariantCulture),
                 ChildOnly.ToString(),
@@ -105,7 +105,7 @@ Partial Public Class FrmSearchTree
                 RememberedTreeStates(key) = state
             End SyncLock
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "FrmSearchTree.CaptureRememberedState", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "FrmSearchTree.CaptureRememberedState", "", Nothing)
         End Try
     End Sub
     Private Sub ForgetRememberedTreeState()
@@ -140,7 +140,7 @@ Partial Public Class FrmSearchTree
             ' ApplyPendingRememberedTreeState.
             _pendingRememberedTreeState = state
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "FrmSearchTree.ApplyRememberedState", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "FrmSearchTree.ApplyRememberedState", "", Nothing)
         End Try
     End Sub
     Private Sub ApplyPendingRememberedTreeState()
@@ -166,7 +166,7 @@ Partial Public Class FrmSearchTree
                 Exit For
             Next
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "FrmSearchTree.ApplyRememberedFocus", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "FrmSearchTree.ApplyRememberedFocus", "", Nothing)
         End Try
     End Sub
     Private Function ClearRememberableSearchState() As Boolean
@@ -200,7 +200,7 @@ Partial Public Class FrmSearchTree
             _lastAppliedRequestSignature = ""
             _lastAppliedRequestUtc = Date.MinValue
             ResetSelectedTreeValues()
-            If SilaStartupPerformanceSwitches.AccountSearchScopeMemo Then
+            If VelratoStartupPerformanceSwitches.AccountSearchScopeMemo Then
                 EnsureSubLedgerScopeAsync()
             Else
                 EnsureSubLedgerScope()
@@ -236,7 +236,7 @@ Partial Public Class FrmSearchTree
         ' Marked resolved first, so resolution runs once per showing; a failure below still counts
         ' as resolved, with no scope.
         _subLedgerResolved = True
-        _dialogCompanySource = SilaReadOnlyDataLoader.CaptureCompanySource()
+        _dialogCompanySource = VelratoReadOnlyDataLoader.CaptureCompanySource()
         _subLedgerOwnsRoots = False
         _subLedgerScope = Nothing
         _subLedgerCallerRoots = AllowedAccountRoots
@@ -245,7 +245,7 @@ Partial Public Class FrmSearchTree
         If Not AccountGroupsOnly AndAlso (AllowedAccountRoots Is Nothing OrElse AllowParties) AndAlso
            String.IsNullOrEmpty(SQLQuery) AndAlso OBJ IsNot Nothing AndAlso OBJ.SQLconn IsNot Nothing Then
             Try
-                _subLedgerScope = SilaSubLedgerPickPolicy.ResolveFor(
+                _subLedgerScope = VelratoSubLedgerPickPolicy.ResolveFor(
                     OBJ.SQLconn.ConnectionString,
                     SubLedgerRole,
                     SubLedgerTypeHint,

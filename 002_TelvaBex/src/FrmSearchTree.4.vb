@@ -347,7 +347,7 @@ Partial Public Class FrmSearchTree
         If SearchCompanyUnchanged() Then
             ' Drops controls whose party type the user may not pick before deciding. This changes
             ' the scope's list for the rest of the form's life.
-            _subLedgerScope.Controls.RemoveAll(Function(c) Not VelratoSubLedgerPickPolicy.CanPickType(VelratoSubLedgerControlService.PartyTypePermission(c.PartyType)))
+            _subLedgerScope.Controls.RemoveAll(Function(c) Not VelratoSubLedgerPickPolicy.CanPickType(SilaSubLedgerControlService.PartyTypePermission(c.PartyType)))
             Try
                 Dim chosen As Long = ChosenSubLedgerControlID()
                 ' 0 tells DecidePick there is no preferred control account.
@@ -364,10 +364,10 @@ Partial Public Class FrmSearchTree
                                 .Kind = If(decision.Outcome = VelratoPartyPickOutcome.ChooseLinkOrControl, FrmPartyControlPick.PickKind.LinkOrControl, FrmPartyControlPick.PickKind.Link),
                                 .PartyName = partyName}
                             For Each link As SilaPartyLinkInfo In decision.Links
-                                pick.Items.Add(New FrmPartyControlPick.PickItem() With {.Key = link.TreeID, .Caption = link.DisplayName, .TypeCaption = VelratoSubLedgerControlService.PartyTypeCaption(link.PartyType)})
+                                pick.Items.Add(New FrmPartyControlPick.PickItem() With {.Key = link.TreeID, .Caption = link.DisplayName, .TypeCaption = SilaSubLedgerControlService.PartyTypeCaption(link.PartyType)})
                             Next
                             For Each ledgerControl As SilaSubLedgerControl In decision.Controls
-                                pick.Items.Add(New FrmPartyControlPick.PickItem() With {.Key = ledgerControl.TreeID, .IsControl = True, .Caption = "جديد تحت «" & ledgerControl.DisplayName & "»", .TypeCaption = VelratoSubLedgerControlService.PartyTypeCaption(ledgerControl.PartyType)})
+                                pick.Items.Add(New FrmPartyControlPick.PickItem() With {.Key = ledgerControl.TreeID, .IsControl = True, .Caption = "جديد تحت «" & ledgerControl.DisplayName & "»", .TypeCaption = SilaSubLedgerControlService.PartyTypeCaption(ledgerControl.PartyType)})
                             Next
                             ' Cancelling, or a non-positive key, leaves the form open with nothing
                             ' selected.
@@ -392,7 +392,7 @@ Partial Public Class FrmSearchTree
                                 .Kind = FrmPartyControlPick.PickKind.Control,
                                 .PartyName = partyName}
                             For Each ledgerControl As SilaSubLedgerControl In decision.Controls
-                                pick.Items.Add(New FrmPartyControlPick.PickItem() With {.Key = ledgerControl.TreeID, .Caption = ledgerControl.TreeNum & " - " & ledgerControl.TreeName, .TypeCaption = VelratoSubLedgerControlService.PartyTypeCaption(ledgerControl.PartyType), .Detail = ledgerControl.Note})
+                                pick.Items.Add(New FrmPartyControlPick.PickItem() With {.Key = ledgerControl.TreeID, .Caption = ledgerControl.TreeNum & " - " & ledgerControl.TreeName, .TypeCaption = SilaSubLedgerControlService.PartyTypeCaption(ledgerControl.PartyType), .Detail = ledgerControl.Note})
                             Next
                             If pick.ShowDialog(Me) <> DialogResult.OK OrElse pick.ChosenKey <= 0 Then
                                 Return

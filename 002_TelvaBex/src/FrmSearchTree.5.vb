@@ -209,7 +209,7 @@ Partial Public Class FrmSearchTree
     Private Function FinancialAccountPredicate() As String
         If Not FinancialAccountsOnly OrElse _subLedgerScope Is Nothing OrElse Not _subLedgerScope.Enabled Then Return ""
         Dim controls = VelratoPartyLinkService.EligibleControls(_subLedgerScope, SubLedgerRole, SubLedgerTypeHint) _
-            .Where(Function(c) VelratoSubLedgerPickPolicy.CanPickType(VelratoSubLedgerControlService.PartyTypePermission(c.PartyType))) _
+            .Where(Function(c) VelratoSubLedgerPickPolicy.CanPickType(SilaSubLedgerControlService.PartyTypePermission(c.PartyType))) _
             .ToList()
         ' An empty control list becomes "0" so the IN() list stays valid.
         Dim ids As String = If(controls.Count = 0, "0", String.Join(",", controls.Select(Function(c) c.TreeID.ToString(System.Globalization.CultureInfo.InvariantCulture))))

@@ -154,7 +154,7 @@ Partial Public Class FrmSearchTree
     ''' </summary>
     Private Function BuildFillGridSignature(Optional normalizedSearchText As String = Nothing) As String
         Dim searchText = If(normalizedSearchText, NormalizeSearchText(GetCurrentSearchText()))
-        Dim sourceSignature = SilaReadOnlyDataLoader.CaptureCompanySource()
+        Dim sourceSignature = VelratoReadOnlyDataLoader.CaptureCompanySource()
         Dim searchKey = SearchSourceSignature(sourceSignature, BuildAccountGridSql(searchText, False) & "|" &
                                               If(PartyRowsActive(), BuildPartyRowsAtOffset(searchText, 0), ""))
         If Not String.Equals(searchKey, _pagingSearchKey, StringComparison.Ordinal) Then
@@ -361,7 +361,7 @@ Partial Public Class FrmSearchTree
                     If IsAccountResultAvailable(CLng(focusedTreeId)) Then
                         ' When a financial-only pick lands on an eligible sub-ledger control
                         ' account, it is returned as a party selection with party ID 0.
-                        If FinancialAccountsOnly AndAlso _subLedgerScope IsNot Nothing AndAlso SilaPartyLinkService.EligibleControls(_subLedgerScope, SubLedgerRole, SubLedgerTypeHint).Any(Function(control) control.AccountID = CLng(focusedTreeId)) Then
+                        If FinancialAccountsOnly AndAlso _subLedgerScope IsNot Nothing AndAlso VelratoPartyLinkService.EligibleControls(_subLedgerScope, SubLedgerRole, SubLedgerTypeHint).Any(Function(control) control.AccountID = CLng(focusedTreeId)) Then
                             SelectPendingParty(0, Convert.ToString(GridView1.GetFocusedRowCellValue(colTreeName)), CLng(focusedTreeId))
                             Me.Close()
                             Return
@@ -491,7 +491,7 @@ Partial Public Class FrmSearchTree
             End If
         End If
 
-        SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+        VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
     End Sub
     ''' <summary>Opens the account card at the selector's current subledger level and returns the created account.</summary>
     Public Shared Function CreatePartyUnder(owner As Form, control As SilaSubLedgerControl, initialName As String) As Long
@@ -535,8 +535,8 @@ Partial Public Class FrmSearchTree
         ' The license check comes first. User number 0 then passes every permission, while any
         ' other user needs a non-null, non-zero value in the column named by the permission. A
         ' missing column or a missing user row denies.
-        If Not SilaModuleAccessService.PermissionLicenseAllowed(permission, True) Then Return False
-        If SilaWorkspaceAuthorizationService.CurrentUserNumber() = 0 Then Return True
+        If Not VelratoModuleAccessService.PermissionLicenseAllowed(permission, True) Then Return False
+        If VelratoWorkspaceAuthorizationService.CurrentUserNumber() = 0 Then Return True
         Return UserDr IsNot Nothing AndAlso
                UserDr.Table.Columns.Contains(permission) AndAlso
                Not IsDBNull(UserDr(permission)) AndAlso Convert.ToInt64(UserDr(permission)) <> 0

@@ -39,7 +39,7 @@ SELECT 9, 9, N'دائنون مختلفون', 'BarOtherDaen', '" & sqlValue(TreeD
                 "BarCustomer", "BarSupplier", "BarEmployee", "BarMasrof", "BarKhazena",
                 "BarBank", "BarMandob", "BarOtherMaden", "BarOtherDaen"
             }
-                If CanCreateAccountType(accountType) AndAlso Not SilaPartyLinkService.SubLedgerHiddenCardItems().Contains(accountType) Then
+                If CanCreateAccountType(accountType) AndAlso Not VelratoPartyLinkService.SubLedgerHiddenCardItems().Contains(accountType) Then
                     allowedTypes.Add("'" & accountType & "'")
                 End If
             Next
@@ -109,12 +109,12 @@ SELECT 9, 9, N'دائنون مختلفون', 'BarOtherDaen', '" & sqlValue(TreeD
         colTreeMelsavel.Caption = "رصيد فرع العمل"
         colTreeMelsavel.ToolTip = "جاري قراءة الرصيد"
 
-        Dim source = SilaReadOnlyDataLoader.CaptureCompanySource()
+        Dim source = VelratoReadOnlyDataLoader.CaptureCompanySource()
         Dim currency As Long
         ' Balances load only when the table was stamped for the current user, permission identity
         ' and company source. Otherwise the columns are prepared but stay empty.
-        If data.ExtendedProperties.Contains("BalanceRowActor") AndAlso CLng(data.ExtendedProperties("BalanceRowActor")) = SilaWorkspaceAuthorizationService.CurrentUserNumber() AndAlso
-           String.Equals(Convert.ToString(data.ExtendedProperties("BalanceRowPermission")), SilaWorkspaceAuthorizationService.CurrentPermissionIdentity(), StringComparison.Ordinal) AndAlso
+        If data.ExtendedProperties.Contains("BalanceRowActor") AndAlso CLng(data.ExtendedProperties("BalanceRowActor")) = VelratoWorkspaceAuthorizationService.CurrentUserNumber() AndAlso
+           String.Equals(Convert.ToString(data.ExtendedProperties("BalanceRowPermission")), VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity(), StringComparison.Ordinal) AndAlso
            String.Equals(Convert.ToString(data.ExtendedProperties("BalanceRowSource")), source, StringComparison.Ordinal) Then
             currency = OBJ.ToDec(SysCurrID, Nothing)
             Dim accountIds = data.Rows.Cast(Of DataRow)().Where(Function(row) Not row.IsNull(BalanceAccountColumn) AndAlso CLng(row(BalanceAccountColumn)) > 0).Select(Function(row) CLng(row(BalanceAccountColumn))).Distinct().ToArray()
@@ -162,7 +162,7 @@ SELECT 9, 9, N'دائنون مختلفون', 'BarOtherDaen', '" & sqlValue(TreeD
                     Await RefreshSearchOtherBalancesAsync(data, accountIds, source, version, ct)
                 Catch ex As OperationCanceledException
                 Catch ex As Exception
-                    SilaFailureDiagnostics.Capture(ex, "AccountSearch.BranchBalances", "", Nothing)
+                    VelratoFailureDiagnostics.Capture(ex, "AccountSearch.BranchBalances", "", Nothing)
                     If Not IsFormUnavailable() AndAlso version = _searchBalanceVersion Then colTreeMelsavel.ToolTip = "الرصيد غير متاح"
                 End Try
             End If
@@ -196,7 +196,7 @@ SELECT 9, 9, N'دائنون مختلفون', 'BarOtherDaen', '" & sqlValue(TreeD
             End Try
         Catch ex As OperationCanceledException
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "AccountSearch.CurrencyBalances", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "AccountSearch.CurrencyBalances", "", Nothing)
             If Not IsFormUnavailable() AndAlso version = _searchBalanceVersion Then colTreeMelsavel.ToolTip = "الرصيد غير متاح"
         End Try
 

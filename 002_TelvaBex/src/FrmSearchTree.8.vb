@@ -40,7 +40,7 @@ Partial Public Class FrmSearchTree
             End If
         Catch ex As OperationCanceledException
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "AccountSearch.OtherBalances", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "AccountSearch.OtherBalances", "", Nothing)
         End Try
     End Function
     Private Async Sub RefreshAfterEscClear()
@@ -64,7 +64,7 @@ Partial Public Class FrmSearchTree
         ' drops its results.
         Dim version As Integer = _subLedgerScopeVersion
         Try
-            _dialogCompanySource = SilaReadOnlyDataLoader.CaptureCompanySource()
+            _dialogCompanySource = VelratoReadOnlyDataLoader.CaptureCompanySource()
             _subLedgerOwnsRoots = False
             _subLedgerScope = Nothing
             _subLedgerCallerRoots = AllowedAccountRoots
@@ -74,7 +74,7 @@ Partial Public Class FrmSearchTree
             ' custom query, or no connection. In those cases scope stays Nothing.
             If Not (AccountGroupsOnly OrElse (AllowedAccountRoots IsNot Nothing AndAlso Not AllowParties) OrElse Not String.IsNullOrEmpty(SQLQuery) OrElse OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing) Then
                 Try
-                    scope = Await SilaSubLedgerPickPolicy.ResolveForCachedAsync(OBJ.SQLconn.ConnectionString, SubLedgerRole, SubLedgerTypeHint, If(showAll, "", SQLConditional))
+                    scope = Await VelratoSubLedgerPickPolicy.ResolveForCachedAsync(OBJ.SQLconn.ConnectionString, SubLedgerRole, SubLedgerTypeHint, If(showAll, "", SQLConditional))
                 Catch
                     scope = Nothing
                 End Try
@@ -116,7 +116,7 @@ Partial Public Class FrmSearchTree
             Dim results As DataSet = Nothing
             If batch.Count > 0 Then
                 Try
-                    results = Await SilaReadOnlyDataLoader.ExecuteCapturedDataSetBatchAsync(batch.ToArray(), _dialogCompanySource, 30, Threading.CancellationToken.None)
+                    results = Await VelratoReadOnlyDataLoader.ExecuteCapturedDataSetBatchAsync(batch.ToArray(), _dialogCompanySource, 30, Threading.CancellationToken.None)
                 Catch
                     results = Nothing
                     ' When the batch fails, the scope is dropped and the form falls back to no
@@ -142,7 +142,7 @@ Partial Public Class FrmSearchTree
 
             If groups Is Nothing AndAlso loadGroups AndAlso _subLedgerScope IsNot Nothing AndAlso FinancialAccountsOnly Then
                 Try
-                    groups = Await SilaReadOnlyDataLoader.ExecuteCapturedDataTableAsync(BuildAccountGroupsSql(), _dialogCompanySource, 30, Threading.CancellationToken.None)
+                    groups = Await VelratoReadOnlyDataLoader.ExecuteCapturedDataTableAsync(BuildAccountGroupsSql(), _dialogCompanySource, 30, Threading.CancellationToken.None)
                 Catch
                     groups = Nothing
                 End Try
@@ -151,7 +151,7 @@ Partial Public Class FrmSearchTree
 
             ApplySubLedgerScopeWith(groups)
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "AccountSearch.SubLedgerScope", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "AccountSearch.SubLedgerScope", "", Nothing)
         End Try
     End Function
     Private Async Sub SubLedgerControl_EditValueChanged(sender As Object, e As EventArgs) Handles SubLedgerControl.EditValueChanged

@@ -108,9 +108,9 @@ Partial Public Class FrmSearchTree
         Dim searchText = If(normalizedSearchText, NormalizeSearchText(GetCurrentSearchText()))
         Dim sqlText = If(finalSql, BuildFillGridSql(searchText))
         Dim sqlTextParty = If(PartyRowsActive(), BuildPartyRowsSql(searchText), "")
-        Dim resultsSource = SilaReadOnlyDataLoader.CaptureCompanySource()
-        Dim requestActor = SilaWorkspaceAuthorizationService.CurrentUserNumber()
-        Dim requestPermission = SilaWorkspaceAuthorizationService.CurrentPermissionIdentity()
+        Dim resultsSource = VelratoReadOnlyDataLoader.CaptureCompanySource()
+        Dim requestActor = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim requestPermission = VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity()
         ' Capture the offsets and the append flag before any await, because they can change while
         ' the query runs.
         Dim accountOffset = _accountPageOffset
@@ -120,14 +120,14 @@ Partial Public Class FrmSearchTree
         ct.ThrowIfCancellationRequested()
         Dim sh As DataTable = Nothing
         Dim shp As DataTable = Nothing
-        If sqlTextParty <> "" AndAlso SilaStartupPerformanceSwitches.AccountSearchScopeMemo Then
-            Dim resultSets = Await SilaReadOnlyDataLoader.ExecuteCapturedDataSetBatchAsync({sqlText, sqlTextParty}, resultsSource, 30, ct)
+        If sqlTextParty <> "" AndAlso VelratoStartupPerformanceSwitches.AccountSearchScopeMemo Then
+            Dim resultSets = Await VelratoReadOnlyDataLoader.ExecuteCapturedDataSetBatchAsync({sqlText, sqlTextParty}, resultsSource, 30, ct)
             sh = resultSets.Tables(0)
             shp = resultSets.Tables(1)
         Else
-            sh = Await SilaReadOnlyDataLoader.ExecuteCapturedDataTableAsync(sqlText, resultsSource, 30, ct)
+            sh = Await VelratoReadOnlyDataLoader.ExecuteCapturedDataTableAsync(sqlText, resultsSource, 30, ct)
             If sqlTextParty <> "" Then
-                shp = Await SilaReadOnlyDataLoader.ExecuteCapturedDataTableAsync(sqlTextParty, resultsSource, 30, ct)
+                shp = Await VelratoReadOnlyDataLoader.ExecuteCapturedDataTableAsync(sqlTextParty, resultsSource, 30, ct)
             End If
         End If
         ' Count the balance rows before party rows are appended, because party rows are then read
@@ -140,7 +140,7 @@ Partial Public Class FrmSearchTree
         ' A version of 0 means the caller passed no version, so only the other checks apply;
         ' results from a different company source are discarded.
         If ct.IsCancellationRequested OrElse IsFormUnavailable() OrElse (requestVersion <> 0 AndAlso requestVersion <> _fillGridRequestVersion) OrElse
-           Not String.Equals(resultsSource, SilaReadOnlyDataLoader.CaptureCompanySource(), StringComparison.Ordinal) Then
+           Not String.Equals(resultsSource, VelratoReadOnlyDataLoader.CaptureCompanySource(), StringComparison.Ordinal) Then
             Exit Function
         End If
 
@@ -182,7 +182,7 @@ Partial Public Class FrmSearchTree
         BtnMoreResults.Enabled = hasAnotherPage
         LabelSearchStatus.Text = "النتائج المعروضة: " & tableForDisplay.Rows.Count.ToString("n0") & If(hasAnotherPage, " — توجد نتائج إضافية", "")
         ' Results are not bound if the user or permission identity changed while loading.
-        If requestActor <> SilaWorkspaceAuthorizationService.CurrentUserNumber() OrElse requestPermission <> SilaWorkspaceAuthorizationService.CurrentPermissionIdentity() Then Exit Function
+        If requestActor <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() OrElse requestPermission <> VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity() Then Exit Function
         tableForDisplay.ExtendedProperties("BalanceRowActor") = requestActor
         tableForDisplay.ExtendedProperties("BalanceRowPermission") = requestPermission
         tableForDisplay.ExtendedProperties("BalanceRowSource") = resultsSource

@@ -161,7 +161,7 @@ Partial Public Class FrmSecurity
         Dim managedKeys = CollectManagedPermissionV2Keys()
         ' Catalog keys with no row in the current tree. Distinct is case-insensitive, so each key
         ' is counted once.
-        Return VelratoPermissionCatalog.All.
+        Return SilaPermissionCatalog.All.
             Select(Function(item) item.PermissionKey).
             Where(Function(key) Not managedKeys.ContainsKey(key)).
             Distinct(StringComparer.OrdinalIgnoreCase).
@@ -180,7 +180,7 @@ Partial Public Class FrmSecurity
         If row Is Nothing OrElse IsDBNull(row("ScopeMode")) Then Return
         Dim resourceKey = Convert.ToString(row("ResourceKey")).Trim()
         If resourceKey = String.Empty Then Return
-        Dim definitions = VelratoPermissionCatalog.ResourceDefinitions(resourceKey)
+        Dim definitions = SilaPermissionCatalog.ResourceDefinitions(resourceKey)
         If definitions.Any(Function(definition) definition.ActionName = "View") Then
             ' Raised only for resources that define a View action. Rows whose ScopeMode is DBNull
             ' were skipped above and stay unset.
@@ -193,7 +193,7 @@ Partial Public Class FrmSecurity
         ' Empty unless a full grant is pending.
         If Not PermissionV2GrantUnavailableCatalogKeys Then Return resources
         For Each key In PermissionV2UnavailableCatalogKeys()
-            Dim definition = VelratoPermissionCatalog.Find(key)
+            Dim definition = SilaPermissionCatalog.Find(key)
             ' Only View keys are kept, and legacy bridge resources are left out.
             If definition IsNot Nothing AndAlso definition.ActionName = "View" AndAlso
                Not String.IsNullOrWhiteSpace(definition.ResourceKey) AndAlso Not IsLegacyBridgeResource(definition.ResourceKey) Then
@@ -208,8 +208,8 @@ Partial Public Class FrmSecurity
         ' Empty unless the full-scope review from a grant is still pending. Key-only role
         ' definitions are excluded.
         If Not PermissionV2FullScopeReviewPending Then Return resources
-        For Each definition In VelratoPermissionCatalog.All
-            If Not VelratoPermissionCatalog.IsKeyOnlyRoleDefinition(definition) AndAlso Not String.IsNullOrWhiteSpace(definition.ResourceKey) Then
+        For Each definition In SilaPermissionCatalog.All
+            If Not SilaPermissionCatalog.IsKeyOnlyRoleDefinition(definition) AndAlso Not String.IsNullOrWhiteSpace(definition.ResourceKey) Then
                 resources.Add(definition.ResourceKey)
             End If
         Next

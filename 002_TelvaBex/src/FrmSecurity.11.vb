@@ -238,7 +238,7 @@ Partial Public Class FrmSecurity
                 For Each action In PermissionV2Actions
                     Dim permissionKey = PermissionV2Key(row, action)
                     If permissionKey = String.Empty Then Continue For
-                    Dim definition = VelratoPermissionCatalog.Find(permissionKey)
+                    Dim definition = SilaPermissionCatalog.Find(permissionKey)
                     If definition Is Nothing OrElse String.IsNullOrWhiteSpace(definition.ResourceKey) Then Continue For
                     AppendPermissionV2ResourceSignature(definition.ResourceKey, permissionKey & "=" & If(PermissionValueToBool(row(action)), "1", "0"))
                 Next
@@ -269,7 +269,7 @@ Partial Public Class FrmSecurity
             For Each action In PermissionV2Actions
                 Dim permissionKey = PermissionV2Key(row, action)
                 If permissionKey = String.Empty Then Continue For
-                Dim definition = VelratoPermissionCatalog.Find(permissionKey)
+                Dim definition = SilaPermissionCatalog.Find(permissionKey)
                 If definition Is Nothing OrElse String.IsNullOrWhiteSpace(definition.ResourceKey) Then Continue For
                 AppendSignatureToken(currentSignatures, definition.ResourceKey, permissionKey & "=" & If(PermissionValueToBool(row(action)), "1", "0"))
             Next
@@ -294,8 +294,8 @@ Partial Public Class FrmSecurity
         If PermissionV2FullScopeReviewPending Then result.UnionWith(FullGrantCurrentOrdinaryResources())
         If PermissionV2FullGrantCommand IsNot Nothing Then
             For Each requestedKey In PermissionV2FullGrantCommand.RequestedKeys
-                Dim definition = VelratoPermissionCatalog.Find(requestedKey)
-                If Not VelratoPermissionCatalog.IsKeyOnlyRoleDefinition(definition) Then result.Add(definition.ResourceKey)
+                Dim definition = SilaPermissionCatalog.Find(requestedKey)
+                If Not SilaPermissionCatalog.IsKeyOnlyRoleDefinition(definition) Then result.Add(definition.ResourceKey)
             Next
         End If
         Return result
@@ -310,7 +310,7 @@ Partial Public Class FrmSecurity
         Dim managedResources = CollectManagedPermissionV2Resources()
         Dim authorizedResources As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         For Each managedKey In CollectManagedPermissionV2Keys()
-            Dim definition = VelratoPermissionCatalog.Find(managedKey)
+            Dim definition = SilaPermissionCatalog.Find(managedKey)
             If definition IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(definition.ResourceKey) Then authorizedResources.Add(definition.ResourceKey)
         Next
         Return reviewedResources.RemoveWhere(Function(resourceKey) managedResources.Contains(resourceKey) AndAlso Not authorizedResources.Contains(resourceKey))
@@ -391,12 +391,12 @@ Partial Public Class FrmSecurity
                 If permissionKey <> String.Empty Then editorKeys.Add(permissionKey)
             Next
         Next
-        Return VelratoPermissionCatalog.All.Where(Function(item) item.DerivedFromKey <> String.Empty AndAlso
+        Return SilaPermissionCatalog.All.Where(Function(item) item.DerivedFromKey <> String.Empty AndAlso
                                                               editorKeys.Contains(item.DerivedFromKey)).ToList()
     End Function
 
     Private Shared Function IsLegacyBridgeResource(resourceKey As String) As Boolean
-        Dim definitions = VelratoPermissionCatalog.ResourceDefinitions(resourceKey)
+        Dim definitions = SilaPermissionCatalog.ResourceDefinitions(resourceKey)
         ' An empty definition list gives False, so unknown resources are not excluded.
         Return definitions.Count > 0 AndAlso definitions.All(Function(item) item.BackfillVersion = 1002)
     End Function

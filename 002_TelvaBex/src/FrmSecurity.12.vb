@@ -37,8 +37,8 @@ Partial Public Class FrmSecurity
         ' reported. The sets above are still extended.
         If OBJ.ToDec(GroupNo.Text) <= 0 Then Return changes
         For Each key In managedKeys
-            Dim definition = VelratoPermissionCatalog.Find(key)
-            If Not VelratoPermissionCatalog.IsKeyOnlyRoleDefinition(definition) Then Continue For
+            Dim definition = SilaPermissionCatalog.Find(key)
+            If Not SilaPermissionCatalog.IsKeyOnlyRoleDefinition(definition) Then Continue For
             ' Resources under review are skipped, so their key-only keys are not reported here.
             If reviewedResources IsNot Nothing AndAlso reviewedResources.Contains(definition.ResourceKey) Then Continue For
             Dim expected As SilaPermissionRoleKeyEditState = Nothing
@@ -127,7 +127,7 @@ Partial Public Class FrmSecurity
         If withheld.Count = 0 Then
             Return String.Empty
         End If
-        Dim classification = VelratoDocumentClassificationEngine.TryEngage(OBJ.SQLconn.ConnectionString)
+        Dim classification = SilaDocumentClassificationEngine.TryEngage(OBJ.SQLconn.ConnectionString)
         ' If the classification engine does not engage, the withheld keys are neither restored nor
         ' reported.
         If classification Is Nothing Then
@@ -207,7 +207,7 @@ Partial Public Class FrmSecurity
                 ' Data scope is set only where ScopeMode is not null and the resource defines a
                 ' View action.
                 If resourceKey <> String.Empty AndAlso Not IsDBNull(row("ScopeMode")) Then
-                    If VelratoPermissionCatalog.ResourceDefinitions(resourceKey).Any(Function(item) item.ActionName = "View") Then
+                    If SilaPermissionCatalog.ResourceDefinitions(resourceKey).Any(Function(item) item.ActionName = "View") Then
                         row("ScopeMode") = CInt(plan.Profile.DataScope)
                     End If
                 End If
@@ -276,7 +276,7 @@ Partial Public Class FrmSecurity
         Dim view = TryCast(TreeListPermissions.GetDataRecordByNode(node), DataRowView)
         If view Is Nothing Then Return False
         Dim resourceKey = Convert.ToString(view("ResourceKey"))
-        Return resourceKey <> String.Empty AndAlso VelratoPermissionCatalog.ResourceDefinitions(resourceKey).Any(
+        Return resourceKey <> String.Empty AndAlso SilaPermissionCatalog.ResourceDefinitions(resourceKey).Any(
             Function(definition) definition.ActionName = "View")
     End Function
 

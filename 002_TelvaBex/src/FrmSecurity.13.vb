@@ -27,7 +27,7 @@ Partial Public Class FrmSecurity
 
             Dim applicationRows = PermissionTreeData.Select("ParentID=0", "SortOrder ASC, ID ASC")
             Dim applicationKeys As New HashSet(Of String)(
-                applicationRows.Select(Function(row) SilaWorkspaceAuthorizationService.PermissionV2ModuleKey(Convert.ToString(row("ModuleKey")))).Where(Function(key) key <> String.Empty),
+                applicationRows.Select(Function(row) VelratoWorkspaceAuthorizationService.PermissionV2ModuleKey(Convert.ToString(row("ModuleKey")))).Where(Function(key) key <> String.Empty),
                 StringComparer.OrdinalIgnoreCase)
 
             For Each row In PermissionTreeData.Select("", "SortOrder ASC, ID ASC")
@@ -118,7 +118,7 @@ Partial Public Class FrmSecurity
         .Caption = caption,
         .Icon = WorkbenchIcon("app", key, "AppFallbackSvg", HomeNoteRowHeight)
     }
-        Dim departmentModuleKey = SilaWorkspaceAuthorizationService.PermissionV2ModuleKey(key)
+        Dim departmentModuleKey = VelratoWorkspaceAuthorizationService.PermissionV2ModuleKey(key)
         ' This comparison is exact and case-sensitive. With no match, ApplicationRowID stays 0.
         Dim applicationRow = PermissionTreeData.Rows.Cast(Of DataRow)().FirstOrDefault(Function(row) row("ModuleKey").ToString = departmentModuleKey)
         If applicationRow IsNot Nothing Then
@@ -145,7 +145,7 @@ Partial Public Class FrmSecurity
     Private Function PermissionV2RequirementRowIDs(moduleKey As String) As List(Of Integer)
         Dim result As New List(Of Integer)
         If String.IsNullOrWhiteSpace(moduleKey) OrElse String.Equals(moduleKey, "additional", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(moduleKey, "general", StringComparison.OrdinalIgnoreCase) OrElse PermissionTreeData Is Nothing Then Return result
-        Dim departmentModuleKey = SilaWorkspaceAuthorizationService.PermissionV2ModuleKey(moduleKey)
+        Dim departmentModuleKey = VelratoWorkspaceAuthorizationService.PermissionV2ModuleKey(moduleKey)
         Dim layout = PermissionWorkbenchLayout.FirstOrDefault(Function(item) item.ModuleKey = moduleKey)
         Dim sourcePages As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         If layout IsNot Nothing Then

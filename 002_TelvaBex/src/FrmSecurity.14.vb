@@ -37,7 +37,7 @@ Partial Public Class FrmSecurity
                 ' 0 and shows False.
                 entry.Granted = If(grantedCount = 0, False, If(grantedCount = entry.PermissionIDs.Count, True, CType(Nothing, Object)))
                 entry.BookSummary = String.Empty
-                Dim functionBookTypes = SilaPermissionBookSelection.DocumentTypes(entry.BookResource)
+                Dim functionBookTypes = VelratoPermissionBookSelection.DocumentTypes(entry.BookResource)
                 If functionBookTypes.Length > 0 Then
                     ' Book rows are not loaded yet, so only a placeholder is shown instead of
                     ' counts.
@@ -337,7 +337,7 @@ Partial Public Class FrmSecurity
             ' Rows whose resource has no document types get the no-books editor, so no books
             ' button appears.
             e.RepositoryItem = If(entry IsNot Nothing AndAlso
-                SilaPermissionBookSelection.DocumentTypes(entry.BookResource).Length > 0,
+                VelratoPermissionBookSelection.DocumentTypes(entry.BookResource).Length > 0,
                 PermissionBooksEditor, PermissionNoBooksEditor)
         End If
     End Sub
@@ -356,7 +356,7 @@ Partial Public Class FrmSecurity
         functionCaption = String.Empty
         ' Applies only in legacy tree mode. V2 mode returns empty.
         If PermissionTreeV2Mode OrElse TreeListPermissions.FocusedNode Is Nothing Then Return String.Empty
-        Dim resource = SilaPermissionBookSelection.LegacyFunctionResource(
+        Dim resource = VelratoPermissionBookSelection.LegacyFunctionResource(
             Convert.ToString(TreeListPermissions.FocusedNode.GetValue("FieldName")))
         If resource = String.Empty Then Return String.Empty
         functionCaption = Convert.ToString(TreeListPermissions.FocusedNode.GetValue("Caption"))

@@ -107,7 +107,7 @@ Partial Public Class FrmSecurity
 
     Private Sub SetupSecurityPermissionTree()
         ' If the V2 setup reports failure, the legacy tree below is built instead.
-        If VelratoPermissionV2SchemaService.UseV2SecurityScreen(Nothing) Then
+        If SilaPermissionV2SchemaService.UseV2SecurityScreen(Nothing) Then
             If SetupSecurityPermissionTreeV2() Then Return
         End If
 

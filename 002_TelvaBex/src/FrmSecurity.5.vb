@@ -286,7 +286,7 @@ Partial Public Class FrmSecurity
     End Sub
 
     Private Function PermissionFieldAlias(ByVal fieldName As String) As String
-        Return VelratoPermissionCatalog.LegacyColumnAlias(fieldName)
+        Return SilaPermissionCatalog.LegacyColumnAlias(fieldName)
     End Function
 
     Private Function ResolveSecurityColumnName(ByVal fieldName As String, ByVal columns As HashSet(Of String)) As String

@@ -318,7 +318,7 @@ Partial Public Class FrmSecurity
             End If
 
             ' -1 is passed for a new group because no group number exists yet.
-            Dim SchemaError As String = VelratoPermissionV2SchemaService.EnsureSchema(Nothing, If(isUpdate, CLng(Obj.ToDec(GroupNo.Text, Nothing)), -1L))
+            Dim SchemaError As String = SilaPermissionV2SchemaService.EnsureSchema(Nothing, If(isUpdate, CLng(Obj.ToDec(GroupNo.Text, Nothing)), -1L))
             If SchemaError <> String.Empty Then Return SchemaError
             Dim Columns As HashSet(Of String) = LoadSecurityColumns()
             DocumentSecrecyNotice = If(PermissionTreeV2Mode, GuardDocumentSecrecyClearances(isUpdate), String.Empty)
@@ -371,8 +371,8 @@ Partial Public Class FrmSecurity
                         ' make to role-managed state aborts the whole save.
                         Dim LateRoleWriteWitness As String = VelratoPermissionPriorPolicyStore.RoleManagedWriteWitness(Connection, Transaction, savedGroupNo)
                         If Not PermissionTreeV2Mode AndAlso isUpdate Then SilaPermissionV2Repository.SaveRole(Connection, Transaction, savedGroupNo, VelratoPermissionPriorPolicyStore.LegacyRoleIntent(Connection, Transaction, savedGroupNo), Nothing, CLng(Obj.ToDec(User, Nothing)), CommittedEditStamp)
-                        If PermissionGroupPinsReady Then VelratoWorkspaceGroupShortcutService.Save(Connection, Transaction, savedGroupNo, PermissionGroupPins.Values)
-                        If PermissionHomeSectionsReady Then VelratoWorkspaceGroupHomeSectionService.Save(Connection, Transaction, savedGroupNo, Math.Max(0L, VelratoWorkspaceAuthorizationService.CurrentUserNumber()), CollectHomeSectionStates())
+                        If PermissionGroupPinsReady Then SilaWorkspaceGroupShortcutService.Save(Connection, Transaction, savedGroupNo, PermissionGroupPins.Values)
+                        If PermissionHomeSectionsReady Then SilaWorkspaceGroupHomeSectionService.Save(Connection, Transaction, savedGroupNo, Math.Max(0L, VelratoWorkspaceAuthorizationService.CurrentUserNumber()), CollectHomeSectionStates())
                         SaveGroupSheets(Connection, Transaction, savedGroupNo)
                         MarkSavedGroupMembersForSessionEnd(Connection, Transaction, savedGroupNo)
                         ' The stamp is re-read after all writes in the same transaction. The next

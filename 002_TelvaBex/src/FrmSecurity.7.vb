@@ -44,7 +44,7 @@ Partial Public Class FrmSecurity
 
         Dim scopeCacheCleared As Boolean = False
         Try
-            SilaWorkspaceAuthorizationService.InvalidateDataScopeCache()
+            VelratoWorkspaceAuthorizationService.InvalidateDataScopeCache()
             scopeCacheCleared = True
         Catch ex As Exception
             Trace.WriteLine("Group save scope cache invalidation failed after commit (DB outcome stands): " & ex.ToString())
@@ -245,7 +245,7 @@ Partial Public Class FrmSecurity
             End Using
             ' Caches are cleared only after the commit. A rollback leaves them untouched.
             SilaPermissionEvaluator.Invalidate()
-            SilaReadOnlyDataLoader.ClearSessionCache()
+            VelratoReadOnlyDataLoader.ClearSessionCache()
             Return String.Empty
         Catch ex As Exception
             Return ex.Message
@@ -255,7 +255,7 @@ Partial Public Class FrmSecurity
     Private Sub RefreshCurrentUserSecurity(savedGroupNo As Long)
         ' Caches are cleared before the reload so the reload reads current data.
         SilaPermissionEvaluator.Invalidate()
-        SilaWorkspaceAuthorizationService.InvalidateDataScopeCache()
+        VelratoWorkspaceAuthorizationService.InvalidateDataScopeCache()
         If Not OBJ.ToDec(User, Nothing) = 0 Then
             UserDt = OBJ.GetDataTable("SELECT * FROM TblSecurity a JOIN TblUser b ON a.GroupNo=b.GroupNo WHERE b.UserNo=" & CLng(OBJ.ToDec(User, Nothing)))
             If UserDt.Rows.Count > 0 Then
@@ -276,7 +276,7 @@ Partial Public Class FrmSecurity
     Private Shared Function OrderWorkflowActionHidden(definition As VelratoPermissionDefinition) As Boolean
         ' Definitions from backfill versions 1050 and 1055 are hidden only while order workflow is
         ' disabled.
-        Return definition IsNot Nothing AndAlso (definition.BackfillVersion = 1050 OrElse definition.BackfillVersion = 1055) AndAlso Not SilaOrderWorkflowSettings.IsEnabled(Nothing)
+        Return definition IsNot Nothing AndAlso (definition.BackfillVersion = 1050 OrElse definition.BackfillVersion = 1055) AndAlso Not VelratoOrderWorkflowSettings.IsEnabled(Nothing)
     End Function
 
     Private Function SetupSecurityPermissionTreeV2() As Boolean

@@ -49,7 +49,7 @@ Partial Public Class FrmSecurity
         Dim visibleV2Definitions = sortedDefinitions _
             .Where(Function(item) Not item.IsContainer AndAlso
                     PermissionScopeAllowed(item.ScopeTag) AndAlso
-                    SilaModuleAccessService.PermissionAvailable(item.LicensePermissionName)) _
+                    VelratoModuleAccessService.PermissionAvailable(item.LicensePermissionName)) _
             .ToList()
         Dim addedModuleDomains = New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
@@ -274,7 +274,7 @@ Partial Public Class FrmSecurity
         If ExcludedRibbonPermissionFields.Contains(fieldName) Then Return False
         If PermissionFieldNames.Contains(fieldName) Then Return False
         Return PermissionVisible(fieldName, scopeTag) AndAlso
-               SilaModuleAccessService.PermissionAvailable(fieldName)
+               VelratoModuleAccessService.PermissionAvailable(fieldName)
     End Function
 
     Private Sub SetPermissionV2CompatibilityRow(rowID As Integer)

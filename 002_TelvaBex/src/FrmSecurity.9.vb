@@ -193,7 +193,7 @@ Partial Public Class FrmSecurity
             If permission IsNot Nothing Then Exit For
         Next
         If permission Is Nothing OrElse String.IsNullOrWhiteSpace(permission.ModuleKey) Then Return Nothing
-        Dim app As SilaAppDefinition = SilaAppCatalog.Find(permission.ModuleKey)
+        Dim app As VelratoAppDefinition = VelratoAppCatalog.Find(permission.ModuleKey)
         If app Is Nothing Then Return Nothing
         Dim item As VelratoWorkspaceModuleDefinition = layout.FirstOrDefault(Function(x) String.Equals(x.Key, app.Key, StringComparison.OrdinalIgnoreCase))
         If item Is Nothing Then Return Nothing

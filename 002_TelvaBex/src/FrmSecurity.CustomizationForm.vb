@@ -142,7 +142,7 @@ Partial Public Class FrmSecurity
         If row Is Nothing Then Return Nothing
 
         ' Actions without a catalog definition fall through to the generic icon.
-        Dim definition = VelratoPermissionCatalog.Find(PermissionV2Key(row, "Access"))
+        Dim definition = SilaPermissionCatalog.Find(PermissionV2Key(row, "Access"))
         Dim actionName = If(definition Is Nothing, String.Empty, definition.ActionName)
         Dim icon As String
         Select Case actionName
@@ -204,7 +204,7 @@ Partial Public Class FrmSecurity
                         .ModuleKey = [module].Key,
                         .SourceCommandName = sourceName,
                         .TargetKind = SilaWorkspaceShortcutTargetKind.RibbonCommand,
-                        .DocumentType = VelratoWorkspaceDocumentCommandResolver.ResolveDocumentType(sourceName, command.DocumentInfo, command.BaseDocumentType)
+                        .DocumentType = SilaWorkspaceDocumentCommandResolver.ResolveDocumentType(sourceName, command.DocumentInfo, command.BaseDocumentType)
                     }
                 End If
             Next
@@ -277,7 +277,7 @@ Partial Public Class FrmSecurity
         PermissionGroupPinsReady = False
         PermissionGroupPins.Clear()
         Try
-            For Each route In VelratoWorkspaceGroupShortcutService.Load(OBJ.SQLconn.ConnectionString, groupNoValue)
+            For Each route In SilaWorkspaceGroupShortcutService.Load(OBJ.SQLconn.ConnectionString, groupNoValue)
                 ' Keyed by SourceCommandName, so there is one pin per command. With duplicate
                 ' names, the later route wins.
                 PermissionGroupPins(route.SourceCommandName) = route
@@ -299,7 +299,7 @@ Partial Public Class FrmSecurity
         PermissionHomeSectionsReady = False
         SetHomeSectionChecks(Nothing)
         Try
-            Dim states = VelratoWorkspaceGroupHomeSectionService.Load(OBJ.SQLconn.ConnectionString, groupNoValue)
+            Dim states = SilaWorkspaceGroupHomeSectionService.Load(OBJ.SQLconn.ConnectionString, groupNoValue)
             ' A Nothing result disables the section box and leaves the sections not ready.
             GroupHomeSections.Enabled = states IsNot Nothing
             If states Is Nothing Then Return

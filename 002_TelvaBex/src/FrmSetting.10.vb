@@ -32,7 +32,7 @@ Partial Public Class FrmSetting
             XtraMessageBox.Show("لا يوجد سجل أداء على هذا الجهاز بعد. اضغط «ابدأ التسجيل» ثم أعد الخطوات البطيئة.", "سجل الأداء", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Return
         End If
-        Dim entryPoint As ZaldaTorEntryPoint = If(SilaMainShellModeResolver.Resolve() = SilaMainShellMode.Workspace,
+        Dim entryPoint As ZaldaTorEntryPoint = If(VelratoMainShellModeResolver.Resolve() = SilaMainShellMode.Workspace,
                                                      ZaldaTorEntryPoint.WorkspaceSettings,
                                                      ZaldaTorEntryPoint.Settings)
         Dim opened As Boolean = False
@@ -71,7 +71,7 @@ Partial Public Class FrmSetting
     End Sub
 
     Private Sub RefreshPerformanceStatus()
-        Dim untilUtc As DateTime? = SilaWorkspacePerformanceOptions.RecordingUntilUtc
+        Dim untilUtc As DateTime? = VelratoWorkspacePerformanceOptions.RecordingUntilUtc
         ' A recording end time in the past counts as not recording.
         If untilUtc.HasValue AndAlso untilUtc.Value > DateTime.UtcNow Then
             ' Integer division truncates, so 1536 bytes shows as 1.
@@ -80,7 +80,7 @@ Partial Public Class FrmSetting
                 " ك.ب · " & SilaWorkspacePerformanceTrace.RecordedErrorCount.ToString() &
                 " أخطاء · " & SilaWorkspacePerformanceTrace.ScreenshotCount().ToString() &
                 " لقطات"
-            TogglePerfScreenshots.IsOn = SilaWorkspacePerformanceOptions.CaptureScreenshots
+            TogglePerfScreenshots.IsOn = VelratoWorkspacePerformanceOptions.CaptureScreenshots
             ' Screenshot capture cannot be changed while a recording is running.
             TogglePerfScreenshots.Enabled = False
             Return
@@ -116,7 +116,7 @@ Partial Public Class FrmSetting
         ' Programmatic sync during refresh is not a user action.
         If _cashierAgentLoading OrElse _cashierAgentBusy Then Return
         ' Availability gate.
-        If Not SilaPrivateFeatures.IsEligible() Then Return
+        If Not VelratoPrivateFeatures.IsEligible() Then Return
         ' Ignore automatic/programmatic toggle events. Only the customer's
         ' click may install or remove the background agent.
         If Not CashierAgentToggle.ContainsFocus Then
@@ -149,7 +149,7 @@ Partial Public Class FrmSetting
         If IsDisposed Then Return
         _cashierAgentBusy = False
         ' Re-enabled only if the user is still eligible after the long-running call.
-        CashierAgentToggle.Enabled = SilaPrivateFeatures.IsEligible()
+        CashierAgentToggle.Enabled = VelratoPrivateFeatures.IsEligible()
         RefreshCashierAgentStatus()
         If code <> 0 Then
             XtraMessageBox.Show(If(off,
@@ -169,8 +169,8 @@ Partial Public Class FrmSetting
         Handles MyBase.Load, Me.Shown
         ' Because AndAlso short-circuits, the permission query runs only when the store is
         ' available and eligible. Its result is cached for the life of this form.
-        Dim show As Boolean = SilaStoreAvailability.IsAvailable AndAlso _
-                              SilaPrivateFeatures.IsEligible() AndAlso _
+        Dim show As Boolean = VelratoStoreAvailability.IsAvailable AndAlso _
+                              VelratoPrivateFeatures.IsEligible() AndAlso _
                               StoreTabAllowedOnce()
         ' Keep visibility current in case availability changed.
         XtraTabPageStore.PageVisible = show
@@ -186,11 +186,11 @@ Partial Public Class FrmSetting
     End Sub
 
     Private Sub EnsureStoreSettings()
-        If storeSettingsAdded OrElse Not SilaStoreAvailability.IsAvailable OrElse Not SilaPrivateFeatures.IsEligible() Then Return
+        If storeSettingsAdded OrElse Not VelratoStoreAvailability.IsAvailable OrElse Not VelratoPrivateFeatures.IsEligible() Then Return
         ' Set before the build, so a failed build is not retried while this form stays open.
         storeSettingsAdded = True
         SilaStoreDesktop.TryAction(Sub()
-                                       XtraTabPageStore.Controls.Add(New SilaStoreSettingsControl(SilaStoreDesktop.Repository()))
+                                       XtraTabPageStore.Controls.Add(New VelratoStoreSettingsControl(SilaStoreDesktop.Repository()))
                                    End Sub)
     End Sub
 
@@ -202,7 +202,7 @@ Partial Public Class FrmSetting
 
     Private Shared Function StoreTabAllowed() As Boolean
         Try
-            Dim userNo As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+            Dim userNo As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
             ' A user number of 0 is always allowed and a negative one is always denied, with no
             ' query.
             If userNo = 0 Then Return True
@@ -238,18 +238,18 @@ Partial Public Class FrmSetting
     Private Sub PrivateSettingsClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         ' Without this, the event source keeps a reference to the closed form and keeps raising
         ' into it.
-        RemoveHandler SilaPrivateFeatures.Changed, AddressOf PrivateSettingsEligibilityChanged
+        RemoveHandler VelratoPrivateFeatures.Changed, AddressOf PrivateSettingsEligibilityChanged
     End Sub
 
     Private Sub RefreshSilaWebSettingsVisibility()
-        Dim show = SilaWebAvailability.IsAvailable AndAlso SilaPrivateFeatures.IsEligible()
+        Dim show = SilaWebAvailability.IsAvailable AndAlso VelratoPrivateFeatures.IsEligible()
         ' Create the tab once, then toggle PageVisible in place.
         If _silaWebSettingsTab Is Nothing Then
             If show Then
                 _silaWebSettingsTab = New SilaWebTab()
                 _silaWebSettingsTab.Controls.Add(New SilaWebSettingsControl(
                         New SilaWebRepository(TelvaBexModule.OBJ.SQLconn.ConnectionString,
-                                              SilaWorkspaceAuthorizationService.CurrentUserNumber())))
+                                              VelratoWorkspaceAuthorizationService.CurrentUserNumber())))
                 XtraTabControl1.TabPages.Add(_silaWebSettingsTab)
             End If
         End If
@@ -261,17 +261,17 @@ Partial Public Class FrmSetting
     Private Async Sub SilaWebSettingsShown(sender As Object, e As EventArgs) Handles Me.Shown
         ' The handler is subscribed before RefreshAsync so that a change produced by that refresh
         ' is applied.
-        AddHandler SilaPrivateFeatures.Changed, AddressOf PrivateSettingsEligibilityChanged
+        AddHandler VelratoPrivateFeatures.Changed, AddressOf PrivateSettingsEligibilityChanged
         ApplySilaPrivateFeatureVisibility()
         ' Refresh eligibility on entry too.
-        Await SilaPrivateFeatures.RefreshAsync()
+        Await VelratoPrivateFeatures.RefreshAsync()
     End Sub
 
     Private Async Sub LoadOfflineStatusLine()
         OfflineStatusLabel.Text = "جارٍ قراءة حالة النسخ المحلية..."
         Dim t As String
         Try
-            t = Await SilaBranchOfflineStatusLine.ReadAsync(TelvaBexModule.OBJ.SQLconn.ConnectionString)
+            t = Await VelratoBranchOfflineStatusLine.ReadAsync(TelvaBexModule.OBJ.SQLconn.ConnectionString)
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             t = "تُعرض الفروع التي لها نسخة محلية بعد الاتصال بالشركة."
         End Try

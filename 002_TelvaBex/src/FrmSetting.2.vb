@@ -244,7 +244,7 @@ Partial Public Class FrmSetting
             If settingsTable Is Nothing OrElse settingsTable.Rows.Count <> 1 Then Return False
             Dim row = settingsTable.Rows(0)
             ' Caches the company settings against the connection they were read from.
-            VelratoMarbleRuntime.CaptureCompanySettings(row, OBJ.SQLconn.ConnectionString)
+            SilaMarbleRuntime.CaptureCompanySettings(row, OBJ.SQLconn.ConnectionString)
             SystemEdit_Marble.IsOn = Not row.IsNull("SystemEdit_Marble") AndAlso
                                      Convert.ToBoolean(row("SystemEdit_Marble"))
             RefreshMarbleSettingsState()
@@ -290,7 +290,7 @@ Partial Public Class FrmSetting
                        Not after.Rows(0).IsNull("SystemEdit_Marble") AndAlso
                        Convert.ToBoolean(after.Rows(0)("SystemEdit_Marble")) = (value = 1)
         If hasAfter Then
-            VelratoMarbleRuntime.CaptureCompanySettings(after.Rows(0), OBJ.SQLconn.ConnectionString)
+            SilaMarbleRuntime.CaptureCompanySettings(after.Rows(0), OBJ.SQLconn.ConnectionString)
             ' Turning marble on without an expense tree or journal sheet (zero or below) queues
             ' the setup notice.
             If value = 1 AndAlso (OBJ.ToDec(after.Rows(0)("MarbleExpenseTreeID")) <= 0D OrElse
@@ -308,7 +308,7 @@ Partial Public Class FrmSetting
             Dim after = OBJ.GetDataTable("SELECT TOP(1) SystemEdit_Marble,MarbleExpenseTreeID,MarbleJournalSheetID,MarbleCatalogVersion,MarbleSchemaReady,ISNULL(ProgGroupNo,0) AS ProgGroupNo " &
                                          "FROM TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber")
             If after Is Nothing OrElse after.Rows.Count <> 1 Then Return
-            VelratoMarbleRuntime.CaptureCompanySettings(after.Rows(0), OBJ.SQLconn.ConnectionString)
+            SilaMarbleRuntime.CaptureCompanySettings(after.Rows(0), OBJ.SQLconn.ConnectionString)
             ' The notice depends on the toggle as shown, not on a saved value.
             _MarbleAccountsNoticePending =
                 SystemEdit_Marble.IsOn AndAlso
@@ -329,7 +329,7 @@ Partial Public Class FrmSetting
         Return ProgSettingColumnExists(OfflineSwitchColumn)
     End Function
     Private Sub RefreshOfflineWorkSetting()
-        Dim webAvailable = VelratoWebAvailability.IsAvailable
+        Dim webAvailable = SilaWebAvailability.IsAvailable
         OfflineWorkGroup.Visible = webAvailable
         ' When web is unavailable the group is hidden and none of its controls are refreshed.
         If Not webAvailable Then Return
@@ -430,7 +430,7 @@ Partial Public Class FrmSetting
         LoadOfflineStatusLine()
     End Sub
     Private Function SaveOfflineWorkGlobalValue() As Boolean
-        If Not VelratoWebAvailability.IsAvailable Then Return True
+        If Not SilaWebAvailability.IsAvailable Then Return True
         If OBJ.ToDec(ProgGroupNo.Text) <> 0 Then Return True
         If Not OfflineColumnsReady() Then Return True
         ' Unlike the marble save, this updates every row with ProgGroupNo 0 or null.
@@ -468,7 +468,7 @@ Partial Public Class FrmSetting
             Return False
         End If
         ' Runs only after the update succeeded.
-        VelratoBranchMailboxSettings.Forget()
+        SilaBranchMailboxSettings.Forget()
         Return True
     End Function
     Private Sub RefreshHospitalInpatientTab(isMedical As Boolean)

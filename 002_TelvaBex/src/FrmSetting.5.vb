@@ -85,7 +85,7 @@ Partial Public Class FrmSetting
 
     Private Function AllowSettingsManagement() As Boolean
         ' A negative user number denies management before any permission lookup.
-        If SilaWorkspaceAuthorizationService.CurrentUserNumber() < 0 Then Return False
+        If VelratoWorkspaceAuthorizationService.CurrentUserNumber() < 0 Then Return False
         Return SilaPermissionEvaluator.EvaluateLegacyPermission("BarSetting", True).ExecuteAllowed
     End Function
 
@@ -333,7 +333,7 @@ Partial Public Class FrmSetting
     End Sub
 
     Private Sub ApplySilaPrivateFeatureVisibility()
-        Dim eligible As Boolean = SilaPrivateFeatures.IsEligible()
+        Dim eligible As Boolean = VelratoPrivateFeatures.IsEligible()
         Me.BtnMainDevice.Visible = eligible
         Me.BtnMainDevice.Enabled = eligible
         Me.CashierAgentGroup.Visible = eligible
@@ -401,9 +401,9 @@ Partial Public Class FrmSetting
     End Function
 
     Private Sub ApplySilaAiTab()
-        Dim eligible As Boolean = SilaPrivateFeatures.IsEligible()
+        Dim eligible As Boolean = VelratoPrivateFeatures.IsEligible()
         XtraTabPage4.PageVisible = eligible
-        If eligible Then LabelSilaAiStatus.Text = SilaAiSettingsStatus.BuildLine()
+        If eligible Then LabelSilaAiStatus.Text = VelratoAiSettingsStatus.BuildLine()
     End Sub
 
     Private Sub RefreshExpirySetting()

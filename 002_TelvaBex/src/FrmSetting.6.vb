@@ -28,7 +28,7 @@ Partial Public Class FrmSetting
         ' empty result means no row or no value and fails the save.
         Dim persistedValue As String = TelvaBexModule.OBJ.GetValue("SELECT TOP(1) UseItemExpiryDates FROM TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber", "UseItemExpiryDates")
 
-        If persistedValue = "" OrElse VelratoExpiryDateSettings.IsOn(persistedValue) <> UseItemExpiryDatesToggle.IsOn Then
+        If persistedValue = "" OrElse SilaExpiryDateSettings.IsOn(persistedValue) <> UseItemExpiryDatesToggle.IsOn Then
             XtraMessageBox.Show("تعذر تأكيد حفظ إعداد تواريخ الصلاحية العام للشركة. تحقق من صف الإعدادات العامة لقاعدة البيانات ثم أعد الحفظ.",
                                 "حفظ الإعدادات", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return False

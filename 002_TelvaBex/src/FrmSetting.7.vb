@@ -67,9 +67,9 @@ Partial Public Class FrmSetting
             Dim receiptBook = CLng(OBJ.ToDec(OrderReceiptBookID.Text))
             Dim issueBook = CLng(OBJ.ToDec(OrderIssueBookID.Text))
             ERR = OBJ.SqlCommand("UPDATE TblProgSetting SET OrderReceiptInvoiceSheet=" &
-                                 SilaOrderWorkflowSettings.PermitInvoiceBookValueSql(receiptBook, 2) &
+                                 VelratoOrderWorkflowSettings.PermitInvoiceBookValueSql(receiptBook, 2) &
                                  ", OrderIssueInvoiceSheet=" &
-                                 SilaOrderWorkflowSettings.PermitInvoiceBookValueSql(issueBook, 1) &
+                                 VelratoOrderWorkflowSettings.PermitInvoiceBookValueSql(issueBook, 1) &
                                  " WHERE ISNULL(ProgGroupNo,0)=0", False)
             If ERR <> "" Then
                 FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.SaveOrderWorkflowGlobalValue", Me, MessageBoxIcon.Warning)
@@ -91,7 +91,7 @@ Partial Public Class FrmSetting
             ' stores 1.
             ERR = OBJ.SqlCommand("UPDATE TblProgSetting SET UseOrderWorkOrder=" & If(OrderWorkOrderToggle.IsOn, 1, 0) &
                                  ", OrderProductionValuation=" & If(OrderProductionValuationEditor.SelectedIndex = 1, "2", "1") &
-                                 ", OrderProductionSheet=" & SilaOrderWorkflowSettings.ProductionBookValueSql(productionBook) &
+                                 ", OrderProductionSheet=" & VelratoOrderWorkflowSettings.ProductionBookValueSql(productionBook) &
                                  ", OrderProductionCreditTree=" & productionCreditSql &
                                  " WHERE ISNULL(ProgGroupNo,0)=0", False)
             If ERR <> "" Then
@@ -99,10 +99,10 @@ Partial Public Class FrmSetting
                 Return False
             End If
         End If
-        SilaOrderWorkflowSettings.Invalidate()
+        VelratoOrderWorkflowSettings.Invalidate()
         ' An UPDATE that matches no row raises no error, so the stored switch is read back and
         ' compared with the toggle. A mismatch fails the save.
-        If SilaOrderWorkflowSettings.IsEnabled(Nothing) <> OrderWorkflowToggle.IsOn Then
+        If VelratoOrderWorkflowSettings.IsEnabled(Nothing) <> OrderWorkflowToggle.IsOn Then
             XtraMessageBox.Show("تعذر تأكيد حفظ إعداد دورة الأوامر العام للشركة. تحقق من صف الإعدادات العامة لقاعدة البيانات ثم أعد الحفظ.", "حفظ الإعدادات", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return False
         End If
@@ -129,7 +129,7 @@ Partial Public Class FrmSetting
         DocumentClassificationToggle.Enabled = False
         ' Without the column the toggle is forced off, whatever the row holds.
         DocumentClassificationToggle.IsOn = available AndAlso
-            SilaProjectSettings.IsOn(GlobalSettingText(_hospitalGlobalRow, "DocumentClassificationEnabled"))
+            VelratoProjectSettings.IsOn(GlobalSettingText(_hospitalGlobalRow, "DocumentClassificationEnabled"))
         If Not available Then
             DocumentClassificationToggle.ToolTip = "يلزم تطبيق تحديث قاعدة الشركة لإتاحة هذا الإعداد."
         End If
@@ -144,12 +144,12 @@ Partial Public Class FrmSetting
         ClassicShellToggle.Visible = classicProgram
         ClassicShellToggle.Enabled = classicProgram AndAlso
                                      available AndAlso
-                                     SilaWorkspaceAuthorizationService.CurrentUserNumber() = 0
+                                     VelratoWorkspaceAuthorizationService.CurrentUserNumber() = 0
 
         ' On means the resolved mode is Workspace. A stored 0 follows the automatic default.
         ClassicShellToggle.IsOn =
-            SilaMainShellModeResolver.ResolveChoice(StoredShellChoice(),
-                                                    SilaMainShellModeResolver.AutomaticWorkspace()) =
+            VelratoMainShellModeResolver.ResolveChoice(StoredShellChoice(),
+                                                    VelratoMainShellModeResolver.AutomaticWorkspace()) =
             SilaMainShellMode.Workspace
 
         If Not available Then
@@ -195,9 +195,9 @@ Partial Public Class FrmSetting
                              Convert.ToString(SilaName),
                              StringComparison.OrdinalIgnoreCase) Then Return True
         If Not ProgSettingColumnExists("SilaClassicShell") Then Return True
-        If SilaWorkspaceAuthorizationService.CurrentUserNumber() <> 0 Then Return True
+        If VelratoWorkspaceAuthorizationService.CurrentUserNumber() <> 0 Then Return True
 
-        Dim automaticWorkspace = SilaMainShellModeResolver.AutomaticWorkspace()
+        Dim automaticWorkspace = VelratoMainShellModeResolver.AutomaticWorkspace()
         ' A toggle matching the automatic default stores 0, so the row keeps following the
         ' default. Otherwise 2 forces Workspace and 1 forces classic. With Workspace as the
         ' default: on stores 0, off stores 1.
@@ -227,7 +227,7 @@ Partial Public Class FrmSetting
         If Not DocumentClassificationToggle.Visible Then Return True
         If OBJ.ToDec(ProgGroupNo.Text) <> 0 Then Return True
         If Not ProgSettingColumnExists("DocumentClassificationEnabled") Then Return True
-        Dim previous = SilaProjectSettings.IsOn(GlobalSettingText(_hospitalGlobalRow, "DocumentClassificationEnabled"))
+        Dim previous = VelratoProjectSettings.IsOn(GlobalSettingText(_hospitalGlobalRow, "DocumentClassificationEnabled"))
         ' Only a change is written. Turning the setting off needs no confirmation.
         If DocumentClassificationToggle.IsOn = previous Then Return True
         If DocumentClassificationToggle.IsOn Then
@@ -262,7 +262,7 @@ Partial Public Class FrmSetting
         End If
         ' The stored value is read back after the write, because an UPDATE matching no row reports
         ' no error.
-        If SilaBranchSettings.IsEnabled() <> UseBranchesToggle.IsOn Then
+        If VelratoBranchSettings.IsEnabled() <> UseBranchesToggle.IsOn Then
             XtraMessageBox.Show("تعذر تأكيد حفظ إعداد الفروع العام للشركة. تحقق من صف الإعدادات العامة لقاعدة البيانات ثم أعد الحفظ.", "حفظ الإعدادات", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return False
         End If
@@ -277,7 +277,7 @@ Partial Public Class FrmSetting
         Dim costCentersEnabled = _hospitalGlobalRow IsNot Nothing AndAlso
                                  _hospitalGlobalRow.Table.Columns.Contains("UseCostCenters") AndAlso
                                  Not String.IsNullOrWhiteSpace(GlobalSettingText(_hospitalGlobalRow, "UseCostCenters")) AndAlso
-                                 Not SilaProjectSettings.IsOn(GlobalSettingText(_hospitalGlobalRow, "UseCostCenters"))
+                                 Not VelratoProjectSettings.IsOn(GlobalSettingText(_hospitalGlobalRow, "UseCostCenters"))
         UseCostCentersToggle.IsOn = Not costCentersEnabled
         If Not available Then
             UseCostCentersToggle.ToolTip = "يلزم تطبيق تحديث قاعدة الشركة لإتاحة هذا الإعداد."

@@ -143,13 +143,13 @@ Partial Public Class FrmSetting
         End If
 
         ' تفريغ تخزين الجداول الثابتة ليعاد بناؤها بعد تغيير الإعدادات
-        SilaReadOnlyDataLoader.ClearSessionCache()
+        VelratoReadOnlyDataLoader.ClearSessionCache()
         ApplyUseSilaWorkspaceToMainForm()
         ApplyMarbleRibbonToMainForm()
         If orderRibbonChanged Then RefreshOrderWorkflowRibbonOnMainForm()
         ShowMarbleAccountsNoticeIfPending()
         SetUserHistory(0, 0, "تعديل الإعدادات", "تعديل إعدادت النظام  عند الساعة: " & Now & " ")
-        SilaAiProviderSettings.Invalidate()
+        VelratoAiProviderSettings.Invalidate()
         ApplySilaAiTab()
         RefreshHospitalBootstrapVisibility()
         ShowSettingsScope(True)
@@ -173,8 +173,8 @@ Partial Public Class FrmSetting
         Dim turnedOn As List(Of String) = BuildSwitchedOnSettings()
         If turnedOn.Count = 0 Then Return results
         Try
-            results = SilaActivityProvisioning.Apply(turnedOn,
-                SilaFinancialStatementsSchemaService.ResolveConnectionString(""), CLng(OBJ.ToDec(User, Nothing)))
+            results = VelratoActivityProvisioning.Apply(turnedOn,
+                VelratoFinancialStatementsSchemaService.ResolveConnectionString(""), CLng(OBJ.ToDec(User, Nothing)))
         Catch ex As Exception
             ' Turns an exception into one failed result, so the user still sees the warning below.
             results = New List(Of VelratoProvisionResult) From {New VelratoProvisionResult() With {
@@ -188,7 +188,7 @@ Partial Public Class FrmSetting
         For Each result In results
             ' A result marked Failed without an exception is neither captured nor shown.
             If result.Failed AndAlso result.Failure IsNot Nothing Then
-                SilaFailureDiagnostics.Capture(result.Failure, "FrmSetting.SilaActivityProvisioning." & result.SettingName, result.SettingName, Nothing)
+                VelratoFailureDiagnostics.Capture(result.Failure, "FrmSetting.SilaActivityProvisioning." & result.SettingName, result.SettingName, Nothing)
                 If result.FailureLine <> "" Then failed.Add(result.FailureLine)
             End If
         Next
@@ -279,7 +279,7 @@ Partial Public Class FrmSetting
     ''' on only once per load.
     ''' </summary>
     Private Function WasSwitchOnAtLoad(ByVal columnName As String) As Boolean
-        Return SilaProjectSettings.IsOn(GlobalSettingText(_hospitalGlobalRow, columnName))
+        Return VelratoProjectSettings.IsOn(GlobalSettingText(_hospitalGlobalRow, columnName))
     End Function
 
     Private Function CostCentersWereOnAtLoad() As Boolean
@@ -290,7 +290,7 @@ Partial Public Class FrmSetting
         End If
         Dim raw As String = GlobalSettingText(_hospitalGlobalRow, "UseCostCenters")
         If String.IsNullOrWhiteSpace(raw) Then Return True
-        Return SilaProjectSettings.IsOn(raw)
+        Return VelratoProjectSettings.IsOn(raw)
     End Function
 
     Private Sub btn_stop_prog_Click(sender As Object, e As EventArgs) Handles btn_stop_prog.Click
@@ -334,7 +334,7 @@ Partial Public Class FrmSetting
     End Sub
 
     Private Sub BtnMainDevice_Click(sender As Object, e As EventArgs) Handles BtnMainDevice.Click
-        If SilaPrivateFeatures.IsEligible() = False Then Exit Sub
+        If VelratoPrivateFeatures.IsEligible() = False Then Exit Sub
 
         Using frm As New FrmMainDeviceServices()
             frm.ShowDialog(Me)
@@ -409,8 +409,8 @@ Partial Public Class FrmSetting
 
     Private Sub CurrName_ButtonClick(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles CurrName.ButtonClick
         ' The delete button goes through the Delete key handler and skips the search dialog.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             CurrName_KeyDown(sender, New System.Windows.Forms.KeyEventArgs(System.Windows.Forms.Keys.Delete))
             Exit Sub
         End If

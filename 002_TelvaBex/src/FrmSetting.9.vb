@@ -21,7 +21,7 @@ Partial Public Class FrmSetting
     Private Sub CurrName_Click(sender As Object, e As EventArgs) Handles CurrName.Click
         ' A click that follows a delete-button press is swallowed here, so clearing the value does
         ' not also open the picker.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If CurrName.Properties.TextEditStyle Then CurrName_ButtonClick(Nothing, Nothing)
     End Sub
 
@@ -145,8 +145,8 @@ Partial Public Class FrmSetting
     Private Sub GroupName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles ProgGroupName.ButtonClick
         ' The delete button acts as the Delete key. It is marked so the Click event that follows
         ' does not reopen the picker.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             GroupName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -296,7 +296,7 @@ Partial Public Class FrmSetting
     End Sub
 
     Private Sub GroupName_Click(sender As Object, e As EventArgs) Handles ProgGroupName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If ProgGroupName.Properties.TextEditStyle Then GroupName_ButtonClick(Nothing, Nothing)
     End Sub
 
@@ -358,12 +358,12 @@ Partial Public Class FrmSetting
     End Sub
 
     Private Sub BtnPerfRecord_Click(sender As Object, e As EventArgs) Handles BtnPerfRecord.Click
-        SilaWorkspacePerformanceOptions.StartRecording(30, OBJ.ToDec(User), TogglePerfScreenshots.IsOn)
+        VelratoWorkspacePerformanceOptions.StartRecording(30, OBJ.ToDec(User), TogglePerfScreenshots.IsOn)
         RefreshPerformanceStatus()
     End Sub
 
     Private Sub BtnPerfStop_Click(sender As Object, e As EventArgs) Handles BtnPerfStop.Click
-        SilaWorkspacePerformanceOptions.StopRecording()
+        VelratoWorkspacePerformanceOptions.StopRecording()
         RefreshPerformanceStatus()
     End Sub
 

@@ -66,8 +66,8 @@ Partial Public Class FrmSheet
     ''' follows recognize this press instead of treating it as a normal click.
     ''' </summary>
     Private Sub EsalHajezTreeName_ButtonClick(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles EsalHajezTreeName_ma.ButtonClick, EsalHajezTreeName_da.ButtonClick, EsalHajezTreeName_ma2.ButtonClick, EsalHajezTreeName_da2.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             EsalHajezTreeName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -142,8 +142,8 @@ Partial Public Class FrmSheet
 #End Region
 
     Private Sub EsalTreeCostName_da_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles EsalTreeCostName_da.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             EsalTreeCostName_da_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -184,15 +184,15 @@ Partial Public Class FrmSheet
     Private Sub EsalTreeCostName_da_Click(sender As Object, e As EventArgs) Handles EsalTreeCostName_da.Click
         ' This skips the click raised by the delete button, so clearing the value does not
         ' immediately reopen the lookup.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         ' In the Standard style a click places the caret for typing. In the other styles a click
         ' opens the lookup.
         If EsalTreeCostName_da.Properties.TextEditStyle <> TextEditStyles.Standard Then EsalTreeCostName_da_ButtonClick(Nothing, Nothing)
     End Sub
 
     Private Sub EsalHajezTreeCostName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles EsalHajezTreeCostName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             EsalHajezTreeCostName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -225,13 +225,13 @@ Partial Public Class FrmSheet
     End Sub
 
     Private Sub EsalHajezTreeCostName_Click(sender As Object, e As EventArgs) Handles EsalHajezTreeCostName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If EsalHajezTreeCostName.Properties.TextEditStyle <> TextEditStyles.Standard Then EsalHajezTreeCostName_ButtonClick(Nothing, Nothing)
     End Sub
 
     Private Sub EsalHajezCurrName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles EsalHajezCurrName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             EsalHajezCurrName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -266,7 +266,7 @@ Partial Public Class FrmSheet
     End Sub
 
     Private Sub EsalHajezCurrName_Click(sender As Object, e As EventArgs) Handles EsalHajezCurrName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If EsalHajezCurrName.Properties.TextEditStyle <> TextEditStyles.Standard Then EsalHajezCurrName_ButtonClick(Nothing, Nothing)
     End Sub
 
@@ -277,9 +277,9 @@ Partial Public Class FrmSheet
     Private Sub EsalHajezCurrID_TextChanged(sender As Object, e As EventArgs) Handles EsalHajezCurrID.TextChanged
         Dim BackColor As Color
         If OBJ.ToDec(EsalHajezCurrID.Text, Nothing) <> 0 AndAlso OBJ.ToDec(EsalHajezCurrID.Text, Nothing) <> SysCurrID Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(EsalHajezCurrName, Color.DarkGray)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(EsalHajezCurrName, Color.DarkGray)
         Else
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(EsalHajezCurrName, BackColor)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(EsalHajezCurrName, BackColor)
         End If
         If OBJ.ToDec(EsalHajezCurrID.Text, Nothing) = 0 Then BackColor = EsalHajezCurrName.BackColor
     End Sub
@@ -290,8 +290,8 @@ Partial Public Class FrmSheet
     End Sub
 
     Private Sub QaidCurrName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles QaidCurrName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             QaidCurrName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -337,7 +337,7 @@ Partial Public Class FrmSheet
     End Sub
 
     Private Sub QaidCurrName_Click(sender As Object, e As EventArgs) Handles QaidCurrName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If QaidCurrName.Properties.TextEditStyle <> TextEditStyles.Standard Then QaidCurrName_ButtonClick(Nothing, Nothing)
     End Sub
 
@@ -345,10 +345,10 @@ Partial Public Class FrmSheet
         Dim backColor As Color
 
         If OBJ.ToDec(QaidCurrID.Text, Nothing) <> 0 AndAlso OBJ.ToDec(QaidCurrID.Text, Nothing) <> SysCurrID Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(QaidCurrName, Color.DarkGray)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(QaidCurrName, Color.DarkGray)
 
         Else
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(QaidCurrName, backColor)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(QaidCurrName, backColor)
         End If
 
         If OBJ.ToDec(QaidCurrID.Text, Nothing) = 0 Then backColor = QaidCurrName.BackColor
@@ -356,8 +356,8 @@ Partial Public Class FrmSheet
     End Sub
 
     Private Sub QaidTreeCostName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles QaidTreeCostName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             QaidTreeCostName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -390,7 +390,7 @@ Partial Public Class FrmSheet
     End Sub
 
     Private Sub QaidTreeCostName_Click(sender As Object, e As EventArgs) Handles QaidTreeCostName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If QaidTreeCostName.Properties.TextEditStyle <> TextEditStyles.Standard Then QaidTreeCostName_ButtonClick(Nothing, Nothing)
     End Sub
 

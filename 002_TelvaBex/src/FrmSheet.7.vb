@@ -254,7 +254,7 @@ Partial Public Class FrmSheet
         PrintingSystem.Links.Add(preLink)
 
         preLink.Component = GridControl1
-        VelratoGridPrint.PrepareRightToLeft(preLink)
+        SilaGridPrint.PrepareRightToLeft(preLink)
         preLink.RightToLeftLayout = True
         VelratoReportFrame.Apply(preLink, BuildPrintFrame())
         PrintingSystem.ExportOptions.PrintPreview.DefaultFileName = "قائمة الدفاتر"

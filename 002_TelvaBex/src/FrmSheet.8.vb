@@ -137,8 +137,8 @@ Partial Public Class FrmSheet
     ''' event that follows consume the mark instead of opening the branch list.
     ''' </summary>
     Private Sub BranchName_ButtonClick(ByVal sender As Object, e As ButtonPressedEventArgs) Handles BranchName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             BranchID.Text = ""
             BranchName.Text = ""
             Exit Sub
@@ -168,7 +168,7 @@ Partial Public Class FrmSheet
         End If
     End Sub
     Private Sub BranchName_Click(sender As Object, e As EventArgs) Handles BranchName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         BranchName_ButtonClick(Nothing, Nothing)
     End Sub
 
@@ -243,8 +243,8 @@ Partial Public Class FrmSheet
 
 
     Private Sub DocumentTypeName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles DocumentTypeName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             DocumentTypeName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -254,7 +254,7 @@ Partial Public Class FrmSheet
         Dim SqlText As String = "SELECT DocumentType AS i, DocumentType AS no, " &
                                 "DocumentTypeName AS name " &
                                 "FROM TblDocumentType " &
-                                SilaOrderWorkflowSettings.HiddenDocumentTypeFilter("DocumentType", "WHERE") &
+                                VelratoOrderWorkflowSettings.HiddenDocumentTypeFilter("DocumentType", "WHERE") &
                                 "ORDER BY " & SilaDocumentTypeNames.DisplayOrderSql("DocumentType") & "; "
         frm.Query = SqlText
         frm.GridView1.Columns.ColumnByName("colName").Caption = "نوع الدفتر"
@@ -306,7 +306,7 @@ Partial Public Class FrmSheet
         End If
     End Sub
     Private Sub DocumentTypeName_Click(sender As Object, e As EventArgs) Handles DocumentTypeName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         ' In plain text-editing style a click places the caret instead of opening the list.
         If DocumentTypeName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then Exit Sub
         DocumentTypeName_ButtonClick(Nothing, Nothing)
@@ -335,8 +335,8 @@ Partial Public Class FrmSheet
                                                                                            TreeName_MardodShra.ButtonClick, TreeName_TotalShra.ButtonClick, TreeName_MardodPay.ButtonClick, TreeName_TotalPay.ButtonClick, TreeName_DriverNisba.ButtonClick,
                                                                                            TreeName_FatoraTree.ButtonClick, TreeName_FatoraTree2.ButtonClick, TreeName_FatoraTreeMasrof.ButtonClick, TreeName_NaqabaNisba.ButtonClick, TreeName_BaladyNisba.ButtonClick, TreeName_MandobMasrof.ButtonClick
 
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If

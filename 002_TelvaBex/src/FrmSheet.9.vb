@@ -14,11 +14,11 @@ Partial Public Class FrmSheet
     ''' click belongs to a delete-button press.
     ''' </summary>
     Private Sub StoreName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles FatoraStoreName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
             ' The delete press is marked first so that the Click handler, through
             ' ConsumeDeleteButtonClick, exits instead of opening the search dialog for the same
             ' press.
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ' Clearing is routed through KeyDown so the ReadOnly and TextEditStyle checks there
             ' apply to the delete button too.
             StoreName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
@@ -58,15 +58,15 @@ Partial Public Class FrmSheet
     End Sub
 
     Private Sub StoreName_Click(sender As Object, e As EventArgs) Handles FatoraStoreName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If FatoraStoreName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             StoreName_ButtonClick(Nothing, Nothing)
         End If
     End Sub
 
     Private Sub FatoraCurrName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles FatoraCurrName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             FatoraCurrName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
@@ -98,7 +98,7 @@ Partial Public Class FrmSheet
     End Sub
 
     Private Sub FatoraCurrName_Click(sender As Object, e As EventArgs) Handles FatoraCurrName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If FatoraCurrName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             FatoraCurrName_ButtonClick(Nothing, Nothing)
         End If
@@ -109,10 +109,10 @@ Partial Public Class FrmSheet
         ' Zero or an empty ID counts as no foreign currency. Only an ID that differs from
         ' SysCurrID is shaded DarkGray, for example SysCurrID 1 with ID 3.
         If OBJ.ToDec(FatoraCurrID.Text, Nothing) <> 0 AndAlso OBJ.ToDec(FatoraCurrID.Text, Nothing) <> SysCurrID Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(FatoraCurrName, Color.DarkGray)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(FatoraCurrName, Color.DarkGray)
         Else
             ' xBack is still the default Color value when it is passed here.
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(FatoraCurrName, xBack)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(FatoraCurrName, xBack)
         End If
         If OBJ.ToDec(FatoraCurrID.Text, Nothing) = 0 Then xBack = FatoraCurrName.BackColor
     End Sub
@@ -131,8 +131,8 @@ Partial Public Class FrmSheet
     End Sub
 
     Private Sub FatoraTreeCostName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles FatoraTreeCostName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             FatoraTreeCostName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
@@ -164,15 +164,15 @@ Partial Public Class FrmSheet
     End Sub
 
     Private Sub FatoraTreeCostName_Click(sender As Object, e As EventArgs) Handles FatoraTreeCostName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If FatoraTreeCostName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             FatoraTreeCostName_ButtonClick(Nothing, Nothing)
         End If
     End Sub
 
     Private Sub FatoraTreeName_Mandob_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles FatoraTreeName_Mandob.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             FatoraTreeName_Mandob_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
@@ -204,7 +204,7 @@ Partial Public Class FrmSheet
     End Sub
 
     Private Sub FatoraTreeName_Mandob_Click(sender As Object, e As EventArgs) Handles FatoraTreeName_Mandob.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If FatoraTreeName_Mandob.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             FatoraTreeName_Mandob_ButtonClick(Nothing, Nothing)
         End If
@@ -231,8 +231,8 @@ Partial Public Class FrmSheet
     End Sub
 
     Private Sub FatoraEntajStoreName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles FatoraEntajStoreName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             FatoraEntajStoreName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
@@ -267,15 +267,15 @@ Partial Public Class FrmSheet
     End Sub
 
     Private Sub FatoraEntajStoreName_Click(sender As Object, e As EventArgs) Handles FatoraEntajStoreName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If FatoraEntajStoreName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             FatoraEntajStoreName_ButtonClick(Nothing, Nothing)
         End If
     End Sub
 
     Private Sub EsalCurrName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles EsalCurrName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             EsalCurrName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
@@ -306,7 +306,7 @@ Partial Public Class FrmSheet
     End Sub
 
     Private Sub EsalCurrName_Click(sender As Object, e As EventArgs) Handles EsalCurrName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If EsalCurrName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             EsalCurrName_ButtonClick(Nothing, Nothing)
         End If
@@ -317,16 +317,16 @@ Partial Public Class FrmSheet
         ' Same rule as for FatoraCurrID: only a non-zero ID that differs from SysCurrID shades
         ' EsalCurrName.
         If OBJ.ToDec(EsalCurrID.Text, Nothing) <> 0 AndAlso OBJ.ToDec(EsalCurrID.Text, Nothing) <> SysCurrID Then
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(EsalCurrName, Color.DarkGray)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(EsalCurrName, Color.DarkGray)
         Else
-            SilaWorkspaceThemeHelper.ApplySemanticBackground(EsalCurrName, xBack)
+            VelratoWorkspaceThemeHelper.ApplySemanticBackground(EsalCurrName, xBack)
         End If
         If OBJ.ToDec(EsalCurrID.Text, Nothing) = 0 Then xBack = EsalCurrName.BackColor
     End Sub
 
     Private Sub EsalTreeCostName_ma_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles EsalTreeCostName_ma.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             EsalTreeCostName_ma_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
@@ -357,7 +357,7 @@ Partial Public Class FrmSheet
     End Sub
 
     Private Sub EsalTreeCostName_ma_Click(sender As Object, e As EventArgs) Handles EsalTreeCostName_ma.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If EsalTreeCostName_ma.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             EsalTreeCostName_ma_ButtonClick(Nothing, Nothing)
         End If
@@ -368,8 +368,8 @@ Partial Public Class FrmSheet
     ''' "ma" pairs EsalTreeName_ma with EsalTreeID_ma.
     ''' </summary>
     Private Sub EsalTreeName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles EsalTreeName_ma.ButtonClick, EsalTreeName_da.ButtonClick, EsalTreeName_ma2.ButtonClick, EsalTreeName_da2.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             EsalTreeName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
@@ -435,7 +435,7 @@ Partial Public Class FrmSheet
         ' The fixed account is written to EsalTreeID_ma, and the line group to EsalTreeID_da.
         Dim xTargetEdit As DevExpress.XtraEditors.TextEdit = If(xingFixedAccount, EsalTreeID_ma, EsalTreeID_da)
 
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
             ' Only the ID box is cleared here. The name editors are left to
             ' SyncVoucherAccountEditors.
             xTargetEdit.Text = ""

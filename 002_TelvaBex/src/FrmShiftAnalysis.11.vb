@@ -241,10 +241,10 @@ ORDER BY TreeNum, TreeNameOnly, RowSort, DocumentDate, SaveTime, QaidID, IDNumbe
     Private Function GetHospitalMovementData() As DataTable
         ' Returns an empty table with no columns whenever hospital data is unavailable or
         ' unreadable.
-        If Not SilaModuleAccessService.ScopeAvailable("Hospital") Then Return New DataTable
+        If Not VelratoModuleAccessService.ScopeAvailable("Hospital") Then Return New DataTable
         Dim ShiftValue = OBJ.ToDec(SelectedShiftID, Nothing)
         ' Both invoice tables need a ShiftID column before the query can be run.
-        If Not SilaHospitalShiftGuard.ShiftColumnExists("TblKhedma") OrElse Not SilaHospitalShiftGuard.ShiftColumnExists("TblAlamalyat") Then
+        If Not VelratoHospitalShiftGuard.ShiftColumnExists("TblKhedma") OrElse Not VelratoHospitalShiftGuard.ShiftColumnExists("TblAlamalyat") Then
             If Not HospitalMovementSchemaWarningShown Then
                 HospitalMovementSchemaWarningShown = True
                 XtraMessageBox.Show("بيانات حركة المستشفى للورديات غير متاحة حتى تكتمل ترقية قاعدة البيانات.", "حركة المستشفى", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)

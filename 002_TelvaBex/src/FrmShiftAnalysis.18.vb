@@ -63,9 +63,9 @@ Partial Public Class FrmShiftAnalysis
         Dim qtyTotal As Decimal = itemsTable.AsEnumerable().Sum(Function(r) CDec(TelvaBex.OBJ.ToDec(r("__Legacy_C6"), Nothing)))
         ' Positions 6 and 8 line up with the quantity and total headers; every other total cell
         ' stays blank.
-        totalsValues(6) = SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Quantity, qtyTotal, CStr(TelvaBex.OBJ.ToDec(qtyTotal, "n3")))
+        totalsValues(6) = VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Quantity, qtyTotal, CStr(TelvaBex.OBJ.ToDec(qtyTotal, "n3")))
         Dim netTotal As Decimal = itemsTable.AsEnumerable().Sum(Function(r) CDec(TelvaBex.OBJ.ToDec(r("__Legacy_C8"), Nothing)))
-        totalsValues(8) = SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, netTotal, CStr(TelvaBex.OBJ.ToDec(netTotal, "n3")))
+        totalsValues(8) = VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, netTotal, CStr(TelvaBex.OBJ.ToDec(netTotal, "n3")))
         AddAllDetailsRow(dt, "Total", totalsValues)
     End Sub
 
@@ -89,7 +89,7 @@ Partial Public Class FrmShiftAnalysis
         report.PrepareReport(title, BuildPrintableHeaderText(title).Replace(title & Environment.NewLine, ""), BuildPrintableFooterText(), If(paper = ShiftPrintPaper.A5, "A5", "A4"))
         ' Number formatting is applied to the report only when a snapshot exists.
         If _shiftNumberOutput IsNot Nothing Then
-            SilaNumberOutputOnly.Prepare(report, _shiftNumberOutput, Nothing, Nothing)
+            VelratoNumberOutputOnly.Prepare(report, _shiftNumberOutput, Nothing, Nothing)
         End If
         Return report
     End Function
@@ -155,9 +155,9 @@ Partial Public Class FrmShiftAnalysis
         ' Totals come from the raw "__Legacy_" columns, as in AddAllDetailsFatoraItemsRows, not
         ' from the printed strings.
         Dim qtyTotal As Decimal = fatoraDetailsTable.AsEnumerable().Sum(Function(r) CDec(TelvaBex.OBJ.ToDec(r("__Legacy_C6"), Nothing)))
-        totalsValues(6) = SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Quantity, qtyTotal, CStr(TelvaBex.OBJ.ToDec(qtyTotal, "n3")))
+        totalsValues(6) = VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Quantity, qtyTotal, CStr(TelvaBex.OBJ.ToDec(qtyTotal, "n3")))
         Dim netTotal As Decimal = fatoraDetailsTable.AsEnumerable().Sum(Function(r) CDec(TelvaBex.OBJ.ToDec(r("__Legacy_C8"), Nothing)))
-        totalsValues(8) = SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, netTotal, CStr(TelvaBex.OBJ.ToDec(netTotal, "n3")))
+        totalsValues(8) = VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, netTotal, CStr(TelvaBex.OBJ.ToDec(netTotal, "n3")))
         AddDesignedReportRow(dt, sectionTitle, "Total", totalsValues)
     End Sub
 

@@ -108,7 +108,7 @@ Partial Public Class FrmShiftAnalysis
     End Function
 
     Private Function Money(value As Object) As String
-        Return SilaNumberOutputOnly.Text(_shiftNumberOutput,
+        Return VelratoNumberOutputOnly.Text(_shiftNumberOutput,
                                          VelratoNumberKind.Amount,
                                          value,
                                          Convert.ToString(OBJ.ToDec(value, "n3")))
@@ -158,36 +158,36 @@ Partial Public Class FrmShiftAnalysis
         AddThermalRow(dt, "إقفال", TxtCloseDate.Text)
 
         AddThermalSectionHeader(dt, "الخزينة")
-        AddThermalRow(dt, "الرصيد السابق", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.OpeningCash, OBJ.ToDec(totals.OpeningCash, "n3")))
-        AddThermalRow(dt, "وارد الخزينة", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.CashOperatingDebit, OBJ.ToDec(totals.CashOperatingDebit, "n3")))
-        AddThermalRow(dt, "صادر الخزينة", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.CashOperatingCredit, OBJ.ToDec(totals.CashOperatingCredit, "n3")))
-        AddThermalRow(dt, "دفتري الخزينة", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.CashBookBalance, OBJ.ToDec(totals.CashBookBalance, "n3")))
-        AddThermalRow(dt, "فعلي الخزينة", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.CashActualBeforeSettlement, OBJ.ToDec(totals.CashActualBeforeSettlement, "n3")))
-        AddThermalRow(dt, "باقي الخزينة", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.CashRemainingAfterSettlement, OBJ.ToDec(totals.CashRemainingAfterSettlement, "n3")))
-        AddThermalRow(dt, "مسلّم الخزينة", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.CashActualBeforeSettlement, OBJ.ToDec(totals.CashActualBeforeSettlement, "n3")))
-        AddThermalRow(dt, "عجز الخزينة", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.CashAjezAmount, OBJ.ToDec(totals.CashAjezAmount, "n3")))
-        AddThermalRow(dt, "زيادة الخزينة", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.CashFaiedAmount, OBJ.ToDec(totals.CashFaiedAmount, "n3")))
+        AddThermalRow(dt, "الرصيد السابق", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.OpeningCash, OBJ.ToDec(totals.OpeningCash, "n3")))
+        AddThermalRow(dt, "وارد الخزينة", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.CashOperatingDebit, OBJ.ToDec(totals.CashOperatingDebit, "n3")))
+        AddThermalRow(dt, "صادر الخزينة", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.CashOperatingCredit, OBJ.ToDec(totals.CashOperatingCredit, "n3")))
+        AddThermalRow(dt, "دفتري الخزينة", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.CashBookBalance, OBJ.ToDec(totals.CashBookBalance, "n3")))
+        AddThermalRow(dt, "فعلي الخزينة", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.CashActualBeforeSettlement, OBJ.ToDec(totals.CashActualBeforeSettlement, "n3")))
+        AddThermalRow(dt, "باقي الخزينة", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.CashRemainingAfterSettlement, OBJ.ToDec(totals.CashRemainingAfterSettlement, "n3")))
+        AddThermalRow(dt, "مسلّم الخزينة", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.CashActualBeforeSettlement, OBJ.ToDec(totals.CashActualBeforeSettlement, "n3")))
+        AddThermalRow(dt, "عجز الخزينة", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.CashAjezAmount, OBJ.ToDec(totals.CashAjezAmount, "n3")))
+        AddThermalRow(dt, "زيادة الخزينة", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.CashFaiedAmount, OBJ.ToDec(totals.CashFaiedAmount, "n3")))
 
         ' The bank/card block is left out entirely when there is nothing printable for the bank.
         If hasBank Then
             AddThermalSectionHeader(dt, "المصرف / البطاقة")
-            AddThermalRow(dt, "الرصيد السابق", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.OpeningBank, OBJ.ToDec(totals.OpeningBank, "n3")))
-            AddThermalRow(dt, "وارد المصرف", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.BankOperatingDebit, OBJ.ToDec(totals.BankOperatingDebit, "n3")))
-            AddThermalRow(dt, "صادر المصرف", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.BankOperatingCredit, OBJ.ToDec(totals.BankOperatingCredit, "n3")))
-            AddThermalRow(dt, "دفتري المصرف", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.BankBookBalance, OBJ.ToDec(totals.BankBookBalance, "n3")))
-            AddThermalRow(dt, "فعلي المصرف", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.BankActualBeforeSettlement, OBJ.ToDec(totals.BankActualBeforeSettlement, "n3")))
-            AddThermalRow(dt, "باقي المصرف", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.BankRemainingAfterSettlement, OBJ.ToDec(totals.BankRemainingAfterSettlement, "n3")))
-            AddThermalRow(dt, "مسلّم المصرف", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.BankActualBeforeSettlement, OBJ.ToDec(totals.BankActualBeforeSettlement, "n3")))
-            AddThermalRow(dt, "عجز المصرف", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.BankAjezAmount, OBJ.ToDec(totals.BankAjezAmount, "n3")))
-            AddThermalRow(dt, "زيادة المصرف", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.BankFaiedAmount, OBJ.ToDec(totals.BankFaiedAmount, "n3")))
+            AddThermalRow(dt, "الرصيد السابق", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.OpeningBank, OBJ.ToDec(totals.OpeningBank, "n3")))
+            AddThermalRow(dt, "وارد المصرف", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.BankOperatingDebit, OBJ.ToDec(totals.BankOperatingDebit, "n3")))
+            AddThermalRow(dt, "صادر المصرف", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.BankOperatingCredit, OBJ.ToDec(totals.BankOperatingCredit, "n3")))
+            AddThermalRow(dt, "دفتري المصرف", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.BankBookBalance, OBJ.ToDec(totals.BankBookBalance, "n3")))
+            AddThermalRow(dt, "فعلي المصرف", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.BankActualBeforeSettlement, OBJ.ToDec(totals.BankActualBeforeSettlement, "n3")))
+            AddThermalRow(dt, "باقي المصرف", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.BankRemainingAfterSettlement, OBJ.ToDec(totals.BankRemainingAfterSettlement, "n3")))
+            AddThermalRow(dt, "مسلّم المصرف", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.BankActualBeforeSettlement, OBJ.ToDec(totals.BankActualBeforeSettlement, "n3")))
+            AddThermalRow(dt, "عجز المصرف", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.BankAjezAmount, OBJ.ToDec(totals.BankAjezAmount, "n3")))
+            AddThermalRow(dt, "زيادة المصرف", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.BankFaiedAmount, OBJ.ToDec(totals.BankFaiedAmount, "n3")))
         End If
 
         AddThermalAccountCloseRows(dt)
 
         AddThermalSectionHeader(dt, "الإيصالات")
-        AddThermalRow(dt, "إيصالات قبض", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.ReceiptInTotal, OBJ.ToDec(totals.ReceiptInTotal, "n3")))
-        AddThermalRow(dt, "إيصالات دفع", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.ReceiptOutTotal, OBJ.ToDec(totals.ReceiptOutTotal, "n3")))
-        AddThermalRow(dt, "إيصالات تسوية", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.ReceiptSettlementTotal, OBJ.ToDec(totals.ReceiptSettlementTotal, "n3")))
+        AddThermalRow(dt, "إيصالات قبض", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.ReceiptInTotal, OBJ.ToDec(totals.ReceiptInTotal, "n3")))
+        AddThermalRow(dt, "إيصالات دفع", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.ReceiptOutTotal, OBJ.ToDec(totals.ReceiptOutTotal, "n3")))
+        AddThermalRow(dt, "إيصالات تسوية", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, totals.ReceiptSettlementTotal, OBJ.ToDec(totals.ReceiptSettlementTotal, "n3")))
         AddThermalEsalAuditCountsRows(dt)
 
         AddThermalSectionHeader(dt, "الفواتير")
@@ -251,10 +251,10 @@ Partial Public Class FrmShiftAnalysis
                 ' The account name is appended after " - " only when it is not empty after
                 ' cleaning.
                 AddThermalRow(dt, Convert.ToString(account("AccountTypeName")) & If(accountName <> "", " - " & accountName, ""), "", "Header")
-                AddThermalRow(dt, "دفتري", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, account("BookBalance"), OBJ.ToDec(account("BookBalance"), "n3")), "InvoiceDetail")
-                AddThermalRow(dt, "فعلي", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, account("ActualAmount"), OBJ.ToDec(account("ActualAmount"), "n3")), "InvoiceDetail")
-                AddThermalRow(dt, "باقي", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, account("RemainingAmount"), OBJ.ToDec(account("RemainingAmount"), "n3")), "InvoiceDetail")
-                AddThermalRow(dt, "فرق", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, account("DifferenceAmount"), OBJ.ToDec(account("DifferenceAmount"), "n3")), "InvoiceDetail")
+                AddThermalRow(dt, "دفتري", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, account("BookBalance"), OBJ.ToDec(account("BookBalance"), "n3")), "InvoiceDetail")
+                AddThermalRow(dt, "فعلي", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, account("ActualAmount"), OBJ.ToDec(account("ActualAmount"), "n3")), "InvoiceDetail")
+                AddThermalRow(dt, "باقي", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, account("RemainingAmount"), OBJ.ToDec(account("RemainingAmount"), "n3")), "InvoiceDetail")
+                AddThermalRow(dt, "فرق", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, account("DifferenceAmount"), OBJ.ToDec(account("DifferenceAmount"), "n3")), "InvoiceDetail")
 
                 Dim AjezAmount = OBJ.ToDec(account("AjezAmount"))
                 Dim FaiedAmount = OBJ.ToDec(account("FaiedAmount"))
@@ -264,10 +264,10 @@ Partial Public Class FrmShiftAnalysis
                 ' Shortage and surplus lines are printed only when non-zero, but they are always
                 ' added to the totals.
                 If AjezAmount <> 0 Then
-                    AddThermalRow(dt, "عجز", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, AjezAmount, OBJ.ToDec(AjezAmount, "n3")), "InvoiceDetail")
+                    AddThermalRow(dt, "عجز", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, AjezAmount, OBJ.ToDec(AjezAmount, "n3")), "InvoiceDetail")
                 End If
                 If FaiedAmount <> 0 Then
-                    AddThermalRow(dt, "زيادة", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, FaiedAmount, OBJ.ToDec(FaiedAmount, "n3")), "InvoiceDetail")
+                    AddThermalRow(dt, "زيادة", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, FaiedAmount, OBJ.ToDec(FaiedAmount, "n3")), "InvoiceDetail")
                 End If
             Next
 
@@ -283,9 +283,9 @@ Partial Public Class FrmShiftAnalysis
         Dim net = OBJ.ToDec(totalAjez) - OBJ.ToDec(totalFaied)
 
         If net > 0 Then
-            AddThermalRow(dt, "صافي العجز", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, net, OBJ.ToDec(net, "n3")), "Header")
+            AddThermalRow(dt, "صافي العجز", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, net, OBJ.ToDec(net, "n3")), "Header")
         ElseIf net < 0 Then
-            AddThermalRow(dt, "صافي الزيادة", SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, Math.Abs(net), OBJ.ToDec(Math.Abs(net), "n3")), "Header")
+            AddThermalRow(dt, "صافي الزيادة", VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, Math.Abs(net), OBJ.ToDec(Math.Abs(net), "n3")), "Header")
         Else
             AddThermalRow(dt, "لا يوجد صافي عجز أو زيادة", "", "Header")
         End If

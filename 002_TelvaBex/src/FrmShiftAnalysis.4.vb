@@ -18,14 +18,14 @@ Partial Public Class FrmShiftAnalysis
         ' When the row's table has a matching "__Number_" column, its value is formatted instead
         ' of the grid cell. Otherwise the cell value is used.
         Dim rawValue As Object = If(row IsNot Nothing AndAlso row.Table.Columns.Contains(rawColumn), row(rawColumn), view.GetRowCellValue(handle, column))
-        Return SilaNumberOutputOnly.Text(_shiftNumberOutput, kind, rawValue, oldValue)
+        Return VelratoNumberOutputOnly.Text(_shiftNumberOutput, kind, rawValue, oldValue)
     End Function
 
     Private Function ShiftPrintTotal(view As DevExpress.XtraGrid.Views.Grid.GridView, field As String, total As Decimal, legacy As String) As String
         Dim kind As VelratoNumberKind
         ' Fields without a number kind keep the legacy total text.
         If Not ShiftNumberFields(view).TryGetValue(field, kind) Then Return legacy
-        Return SilaNumberOutputOnly.Text(_shiftNumberOutput, kind, total, legacy)
+        Return VelratoNumberOutputOnly.Text(_shiftNumberOutput, kind, total, legacy)
     End Function
 
 #Region "Designer Support Functions"

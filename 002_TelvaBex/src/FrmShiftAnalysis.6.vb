@@ -18,7 +18,7 @@ Partial Public Class FrmShiftAnalysis
         ' to ShiftCloseTotals must be added to both this loop and the single-shift copy below.
         If IsMultiShiftScope() Then
             For Each tmpShiftID As Long In ActiveShiftIDs
-                Dim tmpTotals As VelratoShiftCashTotals = VelratoShiftService.GetShiftCloseTotals(tmpShiftID)
+                Dim tmpTotals As SilaShiftCashTotals = VelratoShiftService.GetShiftCloseTotals(tmpShiftID)
                 Target.OpeningCash += tmpTotals.OpeningCash
                 Target.OpeningBank += tmpTotals.OpeningBank
                 Target.OperatingDebit += tmpTotals.OperatingDebit
@@ -62,7 +62,7 @@ Partial Public Class FrmShiftAnalysis
             Return Target
         End If
 
-        Dim Totals As VelratoShiftCashTotals = VelratoShiftService.GetShiftCloseTotals(SelectedShiftID)
+        Dim Totals As SilaShiftCashTotals = VelratoShiftService.GetShiftCloseTotals(SelectedShiftID)
         Target.OpeningCash = Totals.OpeningCash
         Target.OpeningBank = Totals.OpeningBank
         Target.OperatingDebit = Totals.OperatingDebit

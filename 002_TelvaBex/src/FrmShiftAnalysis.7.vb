@@ -110,10 +110,10 @@ ORDER BY ISNULL(NULLIF(LTRIM(RTRIM(a.ItemName)),N''), ISNULL(i.ItemName,N'صنف
             If lastTypeName <> "" AndAlso typeName <> lastTypeName Then lines.Add("----------------")
             lastTypeName = typeName
             lines.Add(typeName & " - " & Convert.ToString(row("SheetName")) &
-                " [إجمالي: " & SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, row("FatoraTotal"), CStr(OBJ.ToDec(row("FatoraTotal"), "n3"))) &
-                " / نقدي: " & SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, row("FatoraCash"), CStr(OBJ.ToDec(row("FatoraCash"), "n3"))) &
-                " / مصرف: " & SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, row("FatoraBank"), CStr(OBJ.ToDec(row("FatoraBank"), "n3"))) &
-                " / آجل: " & SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, row("FatoraDeferred"), CStr(OBJ.ToDec(row("FatoraDeferred"), "n3"))) & "]")
+                " [إجمالي: " & VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, row("FatoraTotal"), CStr(OBJ.ToDec(row("FatoraTotal"), "n3"))) &
+                " / نقدي: " & VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, row("FatoraCash"), CStr(OBJ.ToDec(row("FatoraCash"), "n3"))) &
+                " / مصرف: " & VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, row("FatoraBank"), CStr(OBJ.ToDec(row("FatoraBank"), "n3"))) &
+                " / آجل: " & VelratoNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, row("FatoraDeferred"), CStr(OBJ.ToDec(row("FatoraDeferred"), "n3"))) & "]")
         Next
 
         Return "الفواتير حسب النوع:" & Environment.NewLine & String.Join(Environment.NewLine, lines)

@@ -181,7 +181,7 @@ ORDER BY h.IDNumber DESC"
 
         ' In a restricted session, the document id and description are blanked unless the document
         ' link is reliable, and an extra restriction is appended to the filter.
-        If VelratoDocumentClassification.IsRestrictedSession() Then
+        If SilaDocumentClassification.IsRestrictedSession() Then
             Dim reliableDocumentLink = VelratoClassifiedStatementRows.UserHistoryHasReliableDocumentLink("s")
             Dim classifiedSql = $"
 SELECT h.IDNumber,

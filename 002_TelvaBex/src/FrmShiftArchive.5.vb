@@ -105,7 +105,7 @@ Partial Public Class FrmShiftArchive
         SilaGridPrint.PrepareRightToLeft(link)
         ColumnPlan.PreparePrint(link)
         link.RightToLeftLayout = True
-        SilaReportFrame.Apply(link, BuildPrintFrame(company))
+        VelratoReportFrame.Apply(link, BuildPrintFrame(company))
         PS.ExportOptions.PrintPreview.DefaultFileName = "أرشيف الورديات"
         Return link
     End Function

@@ -65,7 +65,7 @@ Public Class FrmShiftClose
             Return
         End If
 
-        Dim closeTotals As VelratoShiftCashTotals = VelratoShiftService.GetShiftCloseTotals(CurrentShiftID)
+        Dim closeTotals As SilaShiftCashTotals = VelratoShiftService.GetShiftCloseTotals(CurrentShiftID)
         AccountCloseRows = VelratoShiftService.GetShiftAccountCloseRows(CurrentShiftID)
         ' The grid builds its columns from the bound DataTable, so formatting must run after
         ' DataSource is set or it finds no columns.
@@ -608,7 +608,7 @@ Public Class FrmShiftClose
         If Not ConfirmPendingDocumentsBeforeClose(closingShiftID, pendingDocumentsMessage) Then Return
 
         If AccountCloseRows Is Nothing Then AccountCloseRows = TryCast(GridAccountClose.DataSource, DataTable)
-        Dim closeResult As VelratoShiftCloseResult = Nothing
+        Dim closeResult As SilaShiftCloseResult = Nothing
 
         SetCloseBusy(True, "جاري إقفال الوردية وحفظ التسويات...")
         Try
@@ -617,7 +617,7 @@ Public Class FrmShiftClose
             Trace.WriteLine("Shift close UI failed. ShiftID=" & CurrentShiftID.ToString() & "; " & ex.ToString())
             ' An exception is turned into a Failure result so that all failures are reported
             ' through the single IsSuccess branch below.
-            closeResult = VelratoShiftCloseResult.Failure(CurrentShiftID, "تعذر إقفال الوردية بسبب خطأ غير متوقع. لم يتم اعتماد نتيجة الإقفال، ويمكن المحاولة بعد تحديث حالة الوردية.")
+            closeResult = SilaShiftCloseResult.Failure(CurrentShiftID, "تعذر إقفال الوردية بسبب خطأ غير متوقع. لم يتم اعتماد نتيجة الإقفال، ويمكن المحاولة بعد تحديث حالة الوردية.")
         Finally
             SetCloseBusy(False)
         End Try

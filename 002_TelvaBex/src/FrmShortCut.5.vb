@@ -255,7 +255,7 @@ Partial Public Class FrmShortCut
             Dim NameList As String = If(Names.Count = 0, "N''", String.Join(",", Names.ToArray()))
             Dim ShortcutSql As String = "SELECT s.ButtonName, s.ItemID, i.ItemName, i.ItemSar, i.SmartDeviceID FROM TblShortCut s LEFT JOIN TblItem i ON i.ItemID=s.ItemID WHERE s.ButtonName IN (" & NameList & ")"
             Dim TabSql As String = "SELECT TabName, TabText FROM TblTabControl"
-            Dim Result As DataSet = Await SilaReadOnlyDataLoader.ExecuteDataSetBatchAsync(New String() {ShortcutSql, TabSql}, 30, CancellationToken.None)
+            Dim Result As DataSet = Await VelratoReadOnlyDataLoader.ExecuteDataSetBatchAsync(New String() {ShortcutSql, TabSql}, 30, CancellationToken.None)
 
             If LoadVersion <> ShortcutLoadVersion OrElse Me.IsDisposed Then Exit Sub
 

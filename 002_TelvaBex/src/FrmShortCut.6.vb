@@ -24,7 +24,7 @@ Partial Public Class FrmShortCut
         ' Peek rather than Dequeue, so a click that arrives while the invoice is still
         ' entering an item stays queued and is retried on the next tick.
         Dim NextRequest = PendingShortcutClicks.Peek()
-        If SilaStartupPerformanceSwitches.EntryQueueAll AndAlso
+        If VelratoStartupPerformanceSwitches.EntryQueueAll AndAlso
            NextRequest.Context IsNot Nothing AndAlso
            NextRequest.Context.Invoice IsNot Nothing AndAlso
            Not NextRequest.Context.Invoice.IsDisposed AndAlso

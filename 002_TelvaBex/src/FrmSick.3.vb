@@ -19,7 +19,7 @@ Partial Public Class FrmSick
     Private Function BuildSickGridSql(Optional SearchText As String = "") As String
         ' Dashes become spaces, so they split name words and drop out of the mobile search.
         Dim RawSearch = NormalizeArabicText(If(SearchText, "").Trim().Replace("-", " "))
-        Dim Search = SilaSqlText.EscapeLikeText(RawSearch)
+        Dim Search = VelratoSqlText.EscapeLikeText(RawSearch)
         ' Spaces are stripped so a number typed in groups, such as "050 123", matches a mobile
         ' stored without spaces.
         Dim MobileSearch = Search.Replace(" ", "")
@@ -180,7 +180,7 @@ Partial Public Class FrmSick
         If User <> 0 AndAlso UserDr("BarEsalQabd") = 0 Then
             btn_esal_qabd.Enabled = False
         End If
-        SilaWorkspaceThemeHelper.ApplySemanticBackground(mobile_search, SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor, SilaWorkspaceThemeHelper.SuccessColor, 0.18F))
+        VelratoWorkspaceThemeHelper.ApplySemanticBackground(mobile_search, VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, VelratoWorkspaceThemeHelper.SuccessColor, 0.18F))
         SyncNamePartsRow()
     End Sub
 End Class

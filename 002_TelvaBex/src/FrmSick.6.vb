@@ -256,7 +256,7 @@ Partial Public Class FrmSick
         ' the chart.
         If OBJ.ToDec(TreeID.Text) <> 0 Then
             SplashScreenManager.ShowDefaultWaitForm()
-            Dim frm As Form = VelratoAccountScreens.CreateChart()
+            Dim frm As Form = SilaAccountScreens.CreateChart()
             frm.MinimizeBox = False
             frm.ShowDialog()
         End If

@@ -82,8 +82,8 @@ Partial Public Class FrmSickEwa
         End If
 
         Dim report As New RptAdmissionFile()
-        report.ConfigureReport(values, SilaNursingNoteService.ListNotes(enterNoValue))
-        SilaReportBranding.ApplyFooter(report)
+        report.ConfigureReport(values, VelratoNursingNoteService.ListNotes(enterNoValue))
+        VelratoReportBranding.ApplyFooter(report)
         Return report
     End Function
 
@@ -118,7 +118,7 @@ Partial Public Class FrmSickEwa
         Catch ex As Exception
             ' A failure is shown in the title rather than in a dialog. If it happens before the
             ' bind, the grid keeps its previous rows.
-            RegisterTitle.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmSickEwa.BindRegister", "تعذر تحميل سجل ملفات الدخول: " & ex.Message)
+            RegisterTitle.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmSickEwa.BindRegister", "تعذر تحميل سجل ملفات الدخول: " & ex.Message)
         End Try
     End Sub
 
@@ -148,7 +148,7 @@ Partial Public Class FrmSickEwa
             TakeDraftSnapshot()
             StatusLabel.Text = "دخول جديد في قسم «" & EiadaName.Text.Trim() & "»: اختر المريض (F3) ثم الطبيب والغرفة والسرير، ثم التخزين (F10)."
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmSickEwa.ApplyInitialDepartment", "تعذر تجهيز القسم المختار: " & ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmSickEwa.ApplyInitialDepartment", "تعذر تجهيز القسم المختار: " & ex.Message)
         End Try
     End Sub
 
@@ -316,7 +316,7 @@ Partial Public Class FrmSickEwa
             ' permission for the current user.
             If enterNoValue <= 0 Then Exit Sub
             If Not GlobalVariables.FormAccess("الواتساب", False) Then Exit Sub
-            If Not SilaWhatsAppAccessPolicy.HasCurrentBarPermission(SilaWorkspaceAuthorizationService.CurrentUserNumber()) Then Exit Sub
+            If Not VelratoWhatsAppAccessPolicy.HasCurrentBarPermission(VelratoWorkspaceAuthorizationService.CurrentUserNumber()) Then Exit Sub
 
             Dim admission As AdmissionInfo = AdmissionRoomChargeService.ReadAdmission(MedicalClinicalSql.ConnectionString(), enterNoValue)
             ' Without a treating doctor, nothing is offered.
@@ -330,7 +330,7 @@ Partial Public Class FrmSickEwa
             ' The default button is No, so pressing Enter does not queue a send.
             If XtraMessageBox.Show(Me, question, "إرسال عبر واتساب", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) <> DialogResult.Yes Then Exit Sub
 
-            Dim runtimeResult As SilaWhatsAppRuntimeCreateResult = SilaWhatsAppRuntimeComposition.TryCreate(Nothing, Nothing)
+            Dim runtimeResult As SilaWhatsAppRuntimeCreateResult = VelratoWhatsAppRuntimeComposition.TryCreate(Nothing, Nothing)
             If Not runtimeResult.Succeeded Then
                 XtraMessageBox.Show(Me, runtimeResult.UserMessageArabic, "إرسال عبر واتساب", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Sub
@@ -360,7 +360,7 @@ Partial Public Class FrmSickEwa
                 ' Preview files are written under the temp folder, in TelvaBex\WhatsApp\Reports.
                 Dim preview As SilaWhatsAppReportPreview = SilaWhatsAppReportSendWorkflow.CreatePreview(
                     IO.Path.Combine(IO.Path.GetTempPath(), "TelvaBex", "WhatsApp", "Reports"),
-                    "نموذج ملف دخول", queueIntent.DataNo, recipientValidationError, SilaHospitalAdmissionWhatsApp.BuildMessage(admission), AddressOf queueIntent.SaveDocument)
+                    "نموذج ملف دخول", queueIntent.DataNo, recipientValidationError, VelratoHospitalAdmissionWhatsApp.BuildMessage(admission), AddressOf queueIntent.SaveDocument)
                 ' With no doctor account, the item is queued without a linked tree number.
                 queueIntent.dataDocName = If(treeItemNo <= 0, CType(Nothing, Long?), treeItemNo)
                 ' The confirmation callback always returns True. The user's only confirmation is
@@ -369,7 +369,7 @@ Partial Public Class FrmSickEwa
                 If sendResult.Queued Then
                     ' The worker is started only when something was queued. If it fails to start,
                     ' its message is appended to the status, and the queued item stays queued.
-                    Dim workerStart As SilaWhatsAppApplicationWorkerStartResult = SilaWhatsAppApplicationWorkerHost.EnsureStarted()
+                    Dim workerStart As SilaWhatsAppApplicationWorkerStartResult = VelratoWhatsAppApplicationWorkerHost.EnsureStarted()
                     Dim workerStatus As String = If(workerStart.IsRunning, String.Empty, " " & workerStart.UserMessageArabic)
                     StatusLabel.Text = "أُضيف نموذج ملف الدخول إلى قائمة إرسال واتساب للطبيب «" & docName & "»." & workerStatus
                 End If

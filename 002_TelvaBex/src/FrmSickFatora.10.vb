@@ -196,7 +196,7 @@ Partial Public Class FrmSickFatora
     Private Sub BtnNew_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BtnNew.Click
         ' The deleted-document and verified-lock markers are hidden before the order-mode return.
         ' An initialised order form still loses them.
-        VelratoDeletedDocumentUi.Apply(Me, False)
+        SilaDeletedDocumentUi.Apply(Me, False)
         DeletedDocumentLable.Visible = False
         StateVerifiedLock.Visible = False
 

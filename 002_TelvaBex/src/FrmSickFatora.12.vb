@@ -62,7 +62,7 @@ Partial Public Class FrmSickFatora
             Dim PrinterFound As PrinterSettings = New PrinterSettings
             Dim NamePrint As String = PrinterFound.PrinterName
             Dim Rpt As New Rpt_lab_result
-            SilaReportBranding.ApplyFooter(Rpt)
+            VelratoReportBranding.ApplyFooter(Rpt)
             Rpt.DataSource = resultDataTable
             Rpt.PrinterName = NamePrint
 
@@ -70,7 +70,7 @@ Partial Public Class FrmSickFatora
             ' date and the stored months.
             Dim Dateb As Date = CDate(OBJ.GetValue("SELECT BirthDate FROM TblSick WHERE SickNo=" & OBJ.ToDec(resultDataTable.Rows(0)("SickNo"), Nothing), "BirthDate"))
             Dim Month As String = OBJ.GetValue(CStr("SELECT AgeMonths FROM TblSick WHERE SickNo=" & OBJ.ToDec(resultDataTable.Rows(0)("SickNo"), Nothing)), "AgeMonths")
-            Rpt.Parameters("age").Value = SilaPatientAge.PrintParameter(Dateb, Month, Now.Date)
+            Rpt.Parameters("age").Value = VelratoPatientAge.PrintParameter(Dateb, Month, Now.Date)
             Rpt.Parameters("UserName").Value = User
             Rpt.Parameters("name1").Value = OBJ.GetValue("SELECT Titel AS name1 FROM TblInfo", "name1")
             Rpt.Parameters("name2").Value = OBJ.GetValue("SELECT SubTitel AS name2 FROM TblInfo", "name2")

@@ -56,7 +56,7 @@ Partial Public Class FrmSickFatora
                 LoadMedicalInvoiceHeader(id, True)
                 GridControl1.DataSource = khedmaDt
                 DeletedDocumentLable.Visible = True
-                VelratoDeletedDocumentUi.Apply(Me, True)
+                SilaDeletedDocumentUi.Apply(Me, True)
                 BtnSave.Enabled = False
                 BtnDelete.Enabled = False
                 Exit Sub
@@ -109,7 +109,7 @@ Partial Public Class FrmSickFatora
             ewa_setting()
             ApplyHospitalFinancialLockUi()
             DeletedDocumentLable.Visible = isMedicallyDeleted
-            VelratoDeletedDocumentUi.Apply(Me, isMedicallyDeleted)
+            SilaDeletedDocumentUi.Apply(Me, isMedicallyDeleted)
             ' Runs after ewa_setting and ApplyHospitalFinancialLockUi, so a deleted invoice stays
             ' read-only whatever those steps enabled.
             If isMedicallyDeleted Then

@@ -36,7 +36,7 @@ Partial Public Class FrmSickFatora
 
         ' The search text goes into SQL literals. LIKE wildcards are escaped first, and single
         ' quotes are doubled after that.
-        Dim DialogFilterText As String = SilaSqlText.EscapeLikeText(SearchText.Trim).Replace("'", "''")
+        Dim DialogFilterText As String = VelratoSqlText.EscapeLikeText(SearchText.Trim).Replace("'", "''")
         Dim Filter As String = ""
         If DialogFilterText <> "" Then
             Dim FatoraNoFilter As Object = OBJ.ToDec(DialogFilterText)
@@ -83,7 +83,7 @@ Partial Public Class FrmSickFatora
             Exit Sub
         End If
 
-        Dim DialogFilterText As String = SilaSqlText.EscapeLikeText(SearchText.Trim).Replace("'", "''")
+        Dim DialogFilterText As String = VelratoSqlText.EscapeLikeText(SearchText.Trim).Replace("'", "''")
         Dim Filter As String = ""
         If DialogFilterText <> "" Then
             Dim EnterNoNumericFilter As Object = OBJ.ToDec(DialogFilterText)
@@ -121,7 +121,7 @@ Partial Public Class FrmSickFatora
             Exit Sub
         End If
 
-        Dim DialogFilterText As String = SilaSqlText.EscapeLikeText(SearchText.Trim).Replace("'", "''")
+        Dim DialogFilterText As String = VelratoSqlText.EscapeLikeText(SearchText.Trim).Replace("'", "''")
         Dim Filter As String = ""
         If DialogFilterText <> "" Then
             Dim QaidFilter As Object = OBJ.ToDec(DialogFilterText)

@@ -338,7 +338,7 @@ Partial Public Class FrmSickFatora
     Private Function PrepareMedicalOrderBook() As Boolean
         If Not MedicalOrderMode Then Return True
         Dim sheetFilter = If(CLng(OBJ.ToDec(User, Nothing)) = 0, "", " AND SheetID IN (SELECT SheetID FROM TblGroupAndSheet WHERE GroupNo=(SELECT GroupNo FROM TblUser WHERE UserNo=" &
-                                                              CLng(OBJ.ToDec(User, Nothing)).ToString() & "))") & SilaBranchScope.BookCondition("BranchID")
+                                                              CLng(OBJ.ToDec(User, Nothing)).ToString() & "))") & VelratoBranchScope.BookCondition("BranchID")
         Using sheets = OBJ.GetDataTable("SELECT SheetID FROM TblSheet WHERE Del<>1 AND DocumentType=" & FormType_Number.ToString() & sheetFilter)
             If DocumentType_Sheet > 0 Then
                 If sheets.Select("SheetID=" & DocumentType_Sheet.ToString()).Length = 1 Then Return True

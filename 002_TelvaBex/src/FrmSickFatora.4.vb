@@ -78,7 +78,7 @@ Partial Public Class FrmSickFatora
     ''' Delegates to the shared quick-entry criteria (SilaQuickEntry.PopupCriteria).
     ''' </summary>
     Friend Shared Function QuickServiceCriteria(search As String) As CriteriaOperator
-        Return SilaQuickEntry.PopupCriteria(search)
+        Return VelratoQuickEntry.PopupCriteria(search)
     End Function
 
     Private Sub QuickServicePopupFilter(sender As Object, e As DevExpress.XtraEditors.Controls.PopupFilterEventArgs) Handles QuickServiceLookup.PopupFilter
@@ -100,7 +100,7 @@ Partial Public Class FrmSickFatora
     End Sub
 
     Private Sub QuickServiceKey(sender As Object, e As KeyEventArgs) Handles QuickServiceLookup.KeyDown
-        SilaQuickEntry.HandleSuggestEnter(QuickServiceLookup, e,
+        VelratoQuickEntry.HandleSuggestEnter(QuickServiceLookup, e,
             AddressOf AddQuickServiceFromEditor,
             Sub() btn_search_khedma_Click(btn_search_khedma, EventArgs.Empty, 0L),
             Sub() btn_search_khedma_Click(btn_search_khedma, EventArgs.Empty, 0L))

@@ -114,7 +114,7 @@ Partial Public Class FrmSickFatora
             sheetDT = OBJ.GetDataTable("SELECT * FROM TblSheet WHERE Del<>1 AND SheetID=" & DocumentType_Sheet)
             ' A book outside the user's branch scope is treated as not found and falls into the
             ' "choose a book first" message.
-            If Not IsNothing(sheetDT) AndAlso sheetDT.Rows.Count > 0 AndAlso sheetDT.Columns.Contains("BranchID") AndAlso Not VelratoBranchScope.BookAllowed(VelratoDimensionTags.ToId(sheetDT.Rows(0)("BranchID"))) Then sheetDT = Nothing
+            If Not IsNothing(sheetDT) AndAlso sheetDT.Rows.Count > 0 AndAlso sheetDT.Columns.Contains("BranchID") AndAlso Not VelratoBranchScope.BookAllowed(SilaDimensionTags.ToId(sheetDT.Rows(0)("BranchID"))) Then sheetDT = Nothing
             ' The preset book must also be of this form's document type.
             If IsNothing(sheetDT) OrElse sheetDT.Rows.Count = 0 OrElse OBJ.ToDec(sheetDT.Rows(0)("DocumentType"), Nothing) <> FormType_Number Then
                 DevExpress.XtraEditors.XtraMessageBox.Show("يجـب إختـيار دفـتـر أولا", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -173,7 +173,7 @@ Partial Public Class FrmSickFatora
             Exit Sub
         End If
         Me.Text = SelectedSheetName
-        If sheetDT.Columns.Contains("BranchID") AndAlso sheetDT.Rows.Count > 0 Then VelratoBranchBookNotice.ShowOnce(Me, OBJ.ToDec(DocumentType_Sheet, Nothing), VelratoDimensionTags.ToId(sheetDT.Rows(0)("BranchID")), Nothing, Nothing)
+        If sheetDT.Columns.Contains("BranchID") AndAlso sheetDT.Rows.Count > 0 Then VelratoBranchBookNotice.ShowOnce(Me, OBJ.ToDec(DocumentType_Sheet, Nothing), SilaDimensionTags.ToId(sheetDT.Rows(0)("BranchID")), Nothing, Nothing)
         ' Only one starting record is loaded, in this order: patient, invoice, admission entry,
         ' otherwise a new invoice.
         If SelectedSickNo <> 0 Then

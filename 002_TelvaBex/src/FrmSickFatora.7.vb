@@ -66,20 +66,20 @@ Partial Public Class FrmSickFatora
             Return
         End If
 
-        Dim lockResult As SilaHospitalFinancialLock.LockResult =
-            SilaHospitalFinancialLock.EvaluateForDocument(OBJ.SQLconn, Nothing,
+        Dim lockResult As VelratoHospitalFinancialLock.LockResult =
+            VelratoHospitalFinancialLock.EvaluateForDocument(OBJ.SQLconn, Nothing,
                 CLng(DocumentType_Sheet), CLng(OBJ.ToDec(FatoraID.Text)))
 
-        StateVerifiedLock.Visible = (lockResult.State = SilaHospitalFinancialLock.LockState.Locked)
-        HospitalFinancialLockBlocksEditing = SilaHospitalFinancialLock.BlocksEditingForUser(CLng(OBJ.ToDec(User)),
+        StateVerifiedLock.Visible = (lockResult.State = VelratoHospitalFinancialLock.LockState.Locked)
+        HospitalFinancialLockBlocksEditing = VelratoHospitalFinancialLock.BlocksEditingForUser(CLng(OBJ.ToDec(User)),
             lockResult)
 
-        If lockResult.State = SilaHospitalFinancialLock.LockState.Locked Then
+        If lockResult.State = VelratoHospitalFinancialLock.LockState.Locked Then
             HospitalFinancialLockMarker.Text = "مستند مقفـل !!"
             HospitalFinancialLockMarker.ToolTip =
                 "قـيـد مـراجـع — الـمـسـتـنـد مـقـفـل مـالـيـاً. اضغط لإلغاء المراجعة وفك القفل"
             HospitalFinancialLockMarker.Visible = True
-        ElseIf lockResult.State = SilaHospitalFinancialLock.LockState.LockedUnknown Then
+        ElseIf lockResult.State = VelratoHospitalFinancialLock.LockState.LockedUnknown Then
             HospitalFinancialLockMarker.Text = "تعذّر التحقق !!"
             HospitalFinancialLockMarker.ToolTip = "تعـذّر الـتـحـقـق مـن الـقـيـد — الـحـفـظ والـحـذف مـوقـوفـان"
             HospitalFinancialLockMarker.Visible = True
@@ -125,7 +125,7 @@ Partial Public Class FrmSickFatora
         Dim QaidDon As Object = OBJ.ToDec(OBJ.GetValue("SELECT QaidDon FROM TblQaidNo WHERE QaidID=" & QaidID, "QaidDon"))
         ' A second check requires the specific permission for the action that the current QaidDon
         ' implies.
-        Dim nextState As String = SilaDocumentStateAction.LockActionFor(CLng(QaidDon))
+        Dim nextState As String = VelratoDocumentStateAction.LockActionFor(CLng(QaidDon))
         If IsNothing(UserDr) = False AndAlso _
            SilaPermissionEvaluator.CanLockDocument("hospital.invoice." & nextState.ToLowerInvariant()) = False Then
             XtraMessageBox.Show("عذرًا... لا تملك صلاحية «" & If(nextState = "Unlock", "فتح القفل", "قفل وفتح") & "» هذا النوع من المستندات.",
@@ -142,7 +142,7 @@ Partial Public Class FrmSickFatora
         Dim JournalMsg As String = ""
         ' Passes a 5000 timeout. A negative result means the toggle failed, and JournalMsg may
         ' then carry the reason.
-        Dim newState As Integer = SilaHospitalFinancialScope.TryToggleJournalReviewed(OBJ.SQLconn, CLng(QaidID), 5000, JournalMsg)
+        Dim newState As Integer = VelratoHospitalFinancialScope.TryToggleJournalReviewed(OBJ.SQLconn, CLng(QaidID), 5000, JournalMsg)
         If newState < 0 Then
             XtraMessageBox.Show(If(JournalMsg.Trim = "", "تعذر تبديل مراجعة القيد الآن", JournalMsg),
                                  "رسـالة", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Warning)

@@ -3,7 +3,7 @@ Partial Public Class FrmSickFatora
     Inherits DevExpress.XtraEditors.XtraForm
 
     Private Sub SaveInvoiceCore(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim medicalVisitState As SilaHospitalFinancialLock.LockResult
+        Dim medicalVisitState As VelratoHospitalFinancialLock.LockResult
 
         Dim MyDay As Object
         Dim EsalDate As String
@@ -19,13 +19,13 @@ Partial Public Class FrmSickFatora
                 End If
 
                 If Not MedicalClinicalSql.ColumnExists("TblKhedma", "SourceEncounterID") Then
-                    SilaStartupSchemaGate.ReportStaleSchema(MedicalClinicalSql.ConnectionString())
+                    VelratoStartupSchemaGate.ReportStaleSchema(MedicalClinicalSql.ConnectionString())
                     Throw New InvalidOperationException("قاعدة البيانات تحتاج تحديثًا لحفظ ارتباط الفاتورة بالمتابعة. أغلق البرنامج وافتحه من جديد ليتم التحديث.")
                 End If
             Catch ex As Exception
                 ' This catches both the load failure and the two checks above. Any of them aborts
                 ' the save before a field is validated.
-                FrmSilaErrorDetails.ShowFailureWithSeverity(SilaFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات."), ex, "FrmSickFatora.SaveInvoiceCore", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+                FrmSilaErrorDetails.ShowFailureWithSeverity(VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات."), ex, "FrmSickFatora.SaveInvoiceCore", Me, ex.Message, MessageBoxIcon.Exclamation, "")
                 Exit Sub
             End Try
         End If
@@ -177,7 +177,7 @@ Partial Public Class FrmSickFatora
                 ' ShiftID is cleared first, so an invoice that needs no shift stores 0 rather than
                 ' a value left from an earlier save.
                 ShiftID.Text = "0"
-                If HospitalInvoiceSaveRequiresShift() AndAlso Not SilaHospitalShiftGuard.PrepareNewFinancialShift(Me, ShiftID) Then Exit Sub
+                If HospitalInvoiceSaveRequiresShift() AndAlso Not VelratoHospitalShiftGuard.PrepareNewFinancialShift(Me, ShiftID) Then Exit Sub
                 If Not PromptHospitalSettlement() Then Exit Sub
                 ' The number is reserved only after every validation and prompt has passed. A zero
                 ' result means the reservation failed, and nothing has been inserted yet.
@@ -358,7 +358,7 @@ Partial Public Class FrmSickFatora
                 Dim storedShiftError As String = ""
                 ' The stored shift, not the form's, decides whether editing is allowed. It is read
                 ' before the lock and compared again at 372.
-                Dim storedShiftID As Long = SilaHospitalShiftGuard.ReadStoredShiftID("TblKhedma", "FatoraID", CLng(OBJ.ToDec(FatoraID.Text, vbNullString)), storedShiftError)
+                Dim storedShiftID As Long = VelratoHospitalShiftGuard.ReadStoredShiftID("TblKhedma", "FatoraID", CLng(OBJ.ToDec(FatoraID.Text, vbNullString)), storedShiftError)
                 If storedShiftError <> "" Then
                     DevExpress.XtraEditors.XtraMessageBox.Show("تعذر قراءة وردية الفاتورة. أعد فتحها ثم أعد المحاولة" & vbNewLine & storedShiftError, "الأمـان", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Sub
@@ -378,7 +378,7 @@ Partial Public Class FrmSickFatora
                 End If
 
                 Dim editShiftStatus As String = ""
-                If Not SilaHospitalShiftGuard.EditingAllowedForStoredShift(storedShiftID, "فاتورة خدمة رقم: " & OBJ.ToDec(FatoraID.Text, vbNullString), editShiftStatus) Then
+                If Not VelratoHospitalShiftGuard.EditingAllowedForStoredShift(storedShiftID, "فاتورة خدمة رقم: " & OBJ.ToDec(FatoraID.Text, vbNullString), editShiftStatus) Then
                     If IsNothing(e) Then Exit Sub
                     DevExpress.XtraEditors.XtraMessageBox.Show(editShiftStatus, "الأمـان", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Sub
@@ -418,7 +418,7 @@ Partial Public Class FrmSickFatora
                 ' Nothing means the financial lock on this document was not obtained within the
                 ' wait value passed (5000). Every check from here on is repeated under the lock,
                 ' because the user may have spent any amount of time in the payment prompt.
-                Using EditLock As SilaHospitalFinancialScope = SilaHospitalFinancialScope.Acquire(OBJ.SQLconn, DocumentType_Sheet, CLng(OBJ.ToDec(FatoraID.Text, vbNullString)), 5000)
+                Using EditLock As VelratoHospitalFinancialScope = VelratoHospitalFinancialScope.Acquire(OBJ.SQLconn, DocumentType_Sheet, CLng(OBJ.ToDec(FatoraID.Text, vbNullString)), 5000)
                     If EditLock Is Nothing Then
                         DevExpress.XtraEditors.XtraMessageBox.Show("المستند قيد الاستخدام أو مقفل من مستخدم آخر. أعد المحاولة", "الأمـان", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         Exit Sub
@@ -441,20 +441,20 @@ Partial Public Class FrmSickFatora
                     End If
                     ' The shift must still be the one read at 305 and must still allow editing. A
                     ' shift closed while the prompt was open blocks the save here.
-                    If CLng(OBJ.ToDec(lockedInvoiceSnapshot("ShiftID"), vbNullString)) <> storedShiftID OrElse Not SilaHospitalShiftGuard.EditingAllowedForStoredShift(storedShiftID, "فاتورة خدمة رقم: " & OBJ.ToDec(FatoraID.Text, vbNullString), editShiftStatus) Then
+                    If CLng(OBJ.ToDec(lockedInvoiceSnapshot("ShiftID"), vbNullString)) <> storedShiftID OrElse Not VelratoHospitalShiftGuard.EditingAllowedForStoredShift(storedShiftID, "فاتورة خدمة رقم: " & OBJ.ToDec(FatoraID.Text, vbNullString), editShiftStatus) Then
                         DevExpress.XtraEditors.XtraMessageBox.Show("وردية الفاتورة تغيرت أو أُقفلت. أعد فتح الفاتورة ثم أعد المحاولة", "الأمـان", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         Exit Sub
                     End If
 
-                    medicalVisitState = SilaHospitalFinancialLock.EvaluateForDocument(OBJ.SQLconn, Nothing, DocumentType_Sheet, CLng(OBJ.ToDec(FatoraID.Text, vbNullString)))
+                    medicalVisitState = VelratoHospitalFinancialLock.EvaluateForDocument(OBJ.SQLconn, Nothing, DocumentType_Sheet, CLng(OBJ.ToDec(FatoraID.Text, vbNullString)))
                     ' Interactive saves show the lock reason. Non-interactive ones go through the
                     ' document edit-state refusal instead.
-                    If SilaHospitalFinancialLock.BlocksEditingForUser(CLng(OBJ.ToDec(User, vbNullString)), medicalVisitState) Then
+                    If VelratoHospitalFinancialLock.BlocksEditingForUser(CLng(OBJ.ToDec(User, vbNullString)), medicalVisitState) Then
                         If Not IsNothing(e) Then
                             DevExpress.XtraEditors.XtraMessageBox.Show(medicalVisitState.Reason, "الأمـان", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                             Exit Sub
                         End If
-                        SilaDocumentEditState.ShowRefusal(Me, "المستند مقفل؛ افتح قفله من شارة «مقفل» ثم علّقه قبل تعديله.", FatoraID.Text)
+                        VelratoDocumentEditState.ShowRefusal(Me, "المستند مقفل؛ افتح قفله من شارة «مقفل» ثم علّقه قبل تعديله.", FatoraID.Text)
                         Exit Sub
                     End If
 
@@ -471,7 +471,7 @@ Partial Public Class FrmSickFatora
                             DevExpress.XtraEditors.XtraMessageBox.Show("القيد المرتبط تمت مراجعته أثناء فتح المستند؛ أعد فتح المستند بعد إلغاء المراجعة", "الأمـان", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                             Exit Sub
                         End If
-                        SilaDocumentEditState.ShowRefusal(Me, "المستند مقفل؛ افتح قفله من شارة «مقفل» ثم علّقه قبل تعديله.", FatoraID.Text)
+                        VelratoDocumentEditState.ShowRefusal(Me, "المستند مقفل؛ افتح قفله من شارة «مقفل» ثم علّقه قبل تعديله.", FatoraID.Text)
                         Exit Sub
                     End If
 

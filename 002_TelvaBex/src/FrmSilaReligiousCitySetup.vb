@@ -70,24 +70,24 @@ Partial Public Class FrmSilaReligiousCitySetup
         ' A theme change can arrive while the form is being torn down.
         If IsDisposed OrElse Disposing Then Exit Sub
 
-        Dim surface As Color = If(SilaWorkspaceThemeHelper.IsDarkTheme, SilaWorkspaceThemeHelper.WindowColor, Color.White)
+        Dim surface As Color = If(VelratoWorkspaceThemeHelper.IsDarkTheme, VelratoWorkspaceThemeHelper.WindowColor, Color.White)
         ' Tints the surface with the primary colour, more strongly in dark themes (18% versus 8%).
-        Dim headerColor As Color = SilaWorkspaceThemeHelper.Blend(surface, SilaWorkspaceThemeHelper.PrimaryColor, If(SilaWorkspaceThemeHelper.IsDarkTheme, 0.18F, 0.08F))
+        Dim headerColor As Color = VelratoWorkspaceThemeHelper.Blend(surface, VelratoWorkspaceThemeHelper.PrimaryColor, If(VelratoWorkspaceThemeHelper.IsDarkTheme, 0.18F, 0.08F))
 
         pnlHeader.Appearance.BackColor = headerColor
         pnlHeader.Appearance.Options.UseBackColor = True
         pnlHeaderText.Appearance.BackColor = headerColor
         pnlHeaderText.Appearance.Options.UseBackColor = True
-        lblTitle.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetTextColor(headerColor)
+        lblTitle.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetTextColor(headerColor)
         lblTitle.Appearance.Options.UseForeColor = True
-        lblSubtitle.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetMutedTextColor(headerColor)
+        lblSubtitle.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetMutedTextColor(headerColor)
         lblSubtitle.Appearance.Options.UseForeColor = True
 
         pnlBody.Appearance.BackColor = surface
         pnlBody.Appearance.Options.UseBackColor = True
         pnlFooter.Appearance.BackColor = surface
         pnlFooter.Appearance.Options.UseBackColor = True
-        lblStatus.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetTextColor(surface)
+        lblStatus.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetTextColor(surface)
         lblStatus.Appearance.Options.UseForeColor = True
     End Sub
 

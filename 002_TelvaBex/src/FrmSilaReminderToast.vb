@@ -80,7 +80,7 @@ Public Class FrmSilaReminderToast
         ' user's read right. Failing ones are dropped, and if none remain the form hides.
         Do While _current.ReminderID > 0 _
             AndAlso (Not SilaReminderService.IsCurrentContext(ConnectionString, _current.ContextKey) _
-                OrElse Not SilaReminderService.CanReadPersonal(ConnectionString, _current.ReminderID, SilaWorkspaceAuthorizationService.CurrentUserNumber()))
+                OrElse Not SilaReminderService.CanReadPersonal(ConnectionString, _current.ReminderID, VelratoWorkspaceAuthorizationService.CurrentUserNumber()))
             If _queue.Count = 0 Then
                 _current = Nothing
                 Hide()
@@ -217,8 +217,8 @@ Public Class FrmSilaReminderToast
 
     Private Sub ApplyTheme()
         If IsDisposed OrElse Disposing Then Return
-        Dim bg = SilaWorkspaceThemeHelper.ControlColor
-        Dim fg = SilaWorkspaceThemeHelper.GetTextColor(bg)
+        Dim bg = VelratoWorkspaceThemeHelper.ControlColor
+        Dim fg = VelratoWorkspaceThemeHelper.GetTextColor(bg)
         cardPanel.Appearance.BackColor = bg
         cardPanel.Appearance.Options.UseBackColor = True
         pnlText.Appearance.BackColor = bg
@@ -229,13 +229,13 @@ Public Class FrmSilaReminderToast
         Commands.BackColor = bg
         picNotificationIcon.Properties.Appearance.BackColor = bg
         picNotificationIcon.Properties.Appearance.Options.UseBackColor = True
-        lblTitle.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetAccentTextColor(bg, SilaWorkspaceThemeHelper.PrimaryColor)
+        lblTitle.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetAccentTextColor(bg, VelratoWorkspaceThemeHelper.PrimaryColor)
         lblTitle.Appearance.Options.UseForeColor = True
         lblMessage.Appearance.ForeColor = fg
         lblMessage.Appearance.Options.UseForeColor = True
-        lblTime.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetAccentTextColor(bg, SilaWorkspaceThemeHelper.PrimaryColor)
+        lblTime.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetAccentTextColor(bg, VelratoWorkspaceThemeHelper.PrimaryColor)
         lblTime.Appearance.Options.UseForeColor = True
-        lblDetails.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetMutedTextColor(bg)
+        lblDetails.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetMutedTextColor(bg)
         lblDetails.Appearance.Options.UseForeColor = True
     End Sub
 

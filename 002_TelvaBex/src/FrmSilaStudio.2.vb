@@ -61,7 +61,7 @@ Partial Public Class FrmSilaStudio
                 ToDate.EditValue = Nothing
                 If period IsNot Nothing Then
                     ' An unknown or missing preset gives IndexOf -1, which falls back to preset 0.
-                    PeriodBox.SelectedIndex = Math.Max(0, Array.IndexOf(SilaReportPeriod.Presets, If(CStr(period("preset")), "")))
+                    PeriodBox.SelectedIndex = Math.Max(0, Array.IndexOf(VelratoReportPeriod.Presets, If(CStr(period("preset")), "")))
                 ElseIf TokenText(current(periodFromKey)) <> "" OrElse TokenText(current(periodToKey)) <> "" Then
                     ' Index 3 is custom dates; explicit date values saved without a period object
                     ' reopen as custom.
@@ -125,7 +125,7 @@ Partial Public Class FrmSilaStudio
         ' Presets 0-2 are resolved against today and the fiscal year start each time the choice
         ' changes.
         If index >= 0 AndAlso index <= 2 Then
-            Dim range = (New SilaReportPeriod() With {.Preset = SilaReportPeriod.Presets(index)}).Resolve(Date.Today, fiscalYearStart)
+            Dim range = (New VelratoReportPeriod() With {.Preset = VelratoReportPeriod.Presets(index)}).Resolve(Date.Today, fiscalYearStart)
             FromDate.EditValue = range.Key
             ToDate.EditValue = range.Value
         ElseIf custom Then
@@ -183,7 +183,7 @@ Partial Public Class FrmSilaStudio
                 ' run time.
                 params.Remove(periodFromKey)
                 params.Remove(periodToKey)
-                sourceObject("period") = New JObject(New JProperty("preset", SilaReportPeriod.Presets(PeriodBox.SelectedIndex)), New JProperty("from_key", periodFromKey), New JProperty("to_key", periodToKey))
+                sourceObject("period") = New JObject(New JProperty("preset", VelratoReportPeriod.Presets(PeriodBox.SelectedIndex)), New JProperty("from_key", periodFromKey), New JProperty("to_key", periodToKey))
             Case 3
                 ' Custom dates replace any stored preset; either bound alone is allowed.
                 sourceObject.Remove("period")
@@ -280,7 +280,7 @@ Partial Public Class FrmSilaStudio
                 ParamsView.RefreshData()
             End Using
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "SilaStudio.FilterChoice", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "SilaStudio.FilterChoice", "", Nothing)
             Status("لم تُفتح قائمة الاختيار. أعد المحاولة.")
         End Try
     End Sub
@@ -302,7 +302,7 @@ Partial Public Class FrmSilaStudio
         Dim thread As New Thread(
             Sub()
                 Try
-                    source.SetResult(SilaReportStudioRenderer.Render(activeContext, definition, run, token))
+                    source.SetResult(VelratoReportStudioRenderer.Render(activeContext, definition, run, token))
                 Catch ex As Exception
                     ' Render failures surface to the awaiting caller through the task.
                     source.SetException(ex)
@@ -334,7 +334,7 @@ Partial Public Class FrmSilaStudio
         If busy Then Return
         Try
             Using form As New FrmSilaStudioTemplates()
-                SilaFormPlacement.CenterOnOwner(form, Me, False)
+                VelratoFormPlacement.CenterOnOwner(form, Me, False)
                 form.ShowDialog(Me)
             End Using
         Catch ex As Exception

@@ -25,7 +25,7 @@ Partial Public Class FrmSilaStudio
                 "اختر تقريرًا من «تقارير جاهزة» أو من «تقاريري» ثم اضغط «تشغيل»."))
         Catch ex As Exception
             loadFailure = ex
-            SilaFailureDiagnostics.Capture(ex, "SilaStudio.Load", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "SilaStudio.Load", "", Nothing)
             If IsDisposed Then Return
             capabilities = New JObject()
             ApplyCapabilities()

@@ -50,7 +50,7 @@ Partial Public Class FrmSilaStudio
         Catch ex As Exception
             ' Name lookups are supplementary; never fail the report, mark the
             ' requested parameters instead.
-            SilaFailureDiagnostics.Capture(ex, "SilaStudio.FilterNames", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "SilaStudio.FilterNames", "", Nothing)
             If Me.IsDisposed OrElse version <> parameterBindingVersion Then Return
             For Each request In requests
                 ' Failure labels are keyed as "key:value", e.g. "branch:12".

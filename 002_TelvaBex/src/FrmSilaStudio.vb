@@ -63,7 +63,7 @@ Partial Public Class FrmSilaStudio
         ' Only rows whose speaker equals SpeakerUser exactly are tinted, 10% toward the primary
         ' color.
         If CStr(row("Who")) = SpeakerUser Then
-            e.Appearance.BackColor = SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor, SilaWorkspaceThemeHelper.PrimaryColor, 0.1F)
+            e.Appearance.BackColor = VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, VelratoWorkspaceThemeHelper.PrimaryColor, 0.1F)
         End If
     End Sub
 

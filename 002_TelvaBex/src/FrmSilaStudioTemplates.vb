@@ -247,7 +247,7 @@ Public Class FrmSilaStudioTemplates
             FillTemplates(templates)
             Status(If(templateItems.Count = 0, "لا توجد قوالب دفاتر متاحة لهذا المستخدم. القوالب يديرها من يدير الصلاحيات.", "اختر الدفتر ثم اضغط «المصمم الكامل»."))
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "SilaStudio.Templates.Load", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "SilaStudio.Templates.Load", "", Nothing)
             If Not IsDisposed Then Status(FrmSilaStudio.FriendlyError(ex))
         Finally
             If Not IsDisposed Then SetBusy(False)

@@ -83,17 +83,17 @@ Partial Public Class FrmSilaSyncCenter
         If view Is Nothing OrElse e.RowHandle < 0 Then Return
         Select Case SilaWebSyncCenterService.TextOf(view.GetDataRow(e.RowHandle), "State")
             Case "failed"
-                e.Appearance.BackColor = SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor, SilaWorkspaceThemeHelper.DangerColor, 0.16F)
+                e.Appearance.BackColor = VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, VelratoWorkspaceThemeHelper.DangerColor, 0.16F)
             Case "pending", "awaiting_approval"
                 ' Pending rows get the full 0.16 warning blend; awaiting_approval rows get a
                 ' lighter 0.08 so the two states stay distinguishable.
-                e.Appearance.BackColor = SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor, SilaWorkspaceThemeHelper.WarningColor, If(SilaWebSyncCenterService.TextOf(view.GetDataRow(e.RowHandle), "State") = "pending", 0.16F, 0.08F))
+                e.Appearance.BackColor = VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, VelratoWorkspaceThemeHelper.WarningColor, If(SilaWebSyncCenterService.TextOf(view.GetDataRow(e.RowHandle), "State") = "pending", 0.16F, 0.08F))
             Case Else
                 ' Any other state keeps the default appearance, and the semantic appearance is not
                 ' applied.
                 Return
         End Select
-        SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+        VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
     End Sub
 
     Private Sub OpenDetails(id As Guid, editMode As Boolean)
@@ -119,13 +119,13 @@ Partial Public Class FrmSilaSyncCenter
             Clipboard.SetText(_service.CopyForSupport(id))
             StatusLabel.Text = "نُسخ نص الخطأ للدعم (بلا محتوى المستند). الصقه في رسالة الدعم."
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmSilaSyncCenter.CopyButton_Click", "تعذر النسخ: " & ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmSilaSyncCenter.CopyButton_Click", "تعذر النسخ: " & ex.Message)
         End Try
     End Sub
 
     Private Sub FrmSilaSyncCenter_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         ' Only a plain Escape closes the form, and only when SilaEscClose allows it.
-        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Close()
         End If
@@ -192,19 +192,19 @@ Partial Public Class FrmSilaSyncCenter
                     ' Document forms open modeless and owned by this form, so the sync list stays
                     ' usable while they are open.
                     Dim form As New FrmFatora() With {.DocumentType_Sheet = target.SheetID, .SelectedFatoraID = target.DocumentID, .MinimizeBox = False}
-                    SilaFormPlacement.CenterOnOwner(form, Me, False)
+                    VelratoFormPlacement.CenterOnOwner(form, Me, False)
                     form.Show(Me)
                 Case "receipt"
                     Dim form As New FrmEsal() With {.DocumentType_Sheet = target.SheetID, .SelectedEsalID = target.DocumentID, .MinimizeBox = False}
-                    SilaFormPlacement.CenterOnOwner(form, Me, False)
+                    VelratoFormPlacement.CenterOnOwner(form, Me, False)
                     form.Show(Me)
                 Case "currency"
                     Dim form As New FrmCurrencyEsal() With {.DocumentType_Sheet = target.SheetID, .SelectedEsalID = target.DocumentID, .MinimizeBox = False}
-                    SilaFormPlacement.CenterOnOwner(form, Me, False)
+                    VelratoFormPlacement.CenterOnOwner(form, Me, False)
                     form.Show(Me)
                 Case "voucher"
                     Dim form As New FrmFinancialVoucher() With {.DocumentType_Sheet = target.SheetID, .SelectedFinancialTxnID = target.DocumentID, .MinimizeBox = False}
-                    SilaFormPlacement.CenterOnOwner(form, Me, False)
+                    VelratoFormPlacement.CenterOnOwner(form, Me, False)
                     form.Show(Me)
                 Case "countmemo"
                     ' The count memo form opens by store, so DocumentID is used here as the count
@@ -213,11 +213,11 @@ Partial Public Class FrmSilaSyncCenter
                     ' digits.
                     Dim storeID As Long = CLng(OBJ.ToDec(OBJ.GetValue("SELECT ISNULL(StoreID,0) AS StoreID FROM TblItemJardMemo WHERE JardSessionID=" & target.DocumentID.ToString(System.Globalization.CultureInfo.InvariantCulture), "StoreID"), Nothing))
                     Dim form As New FrmItemJardMemo() With {.DocumentType_Sheet = target.SheetID, .InitialStoreID = storeID, .MinimizeBox = False}
-                    SilaFormPlacement.CenterOnOwner(form, Me, False)
+                    VelratoFormPlacement.CenterOnOwner(form, Me, False)
                     form.Show(Me)
                 Case "journal"
                     Dim form As New FrmQaidMaly() With {.DocumentType_Sheet = target.SheetID, .SelectedQaidMalyID = target.DocumentID, .MinimizeBox = False}
-                    SilaFormPlacement.CenterOnOwner(form, Me, False)
+                    VelratoFormPlacement.CenterOnOwner(form, Me, False)
                     form.Show(Me)
             End Select
         Catch ex As Exception

@@ -48,7 +48,7 @@ Partial Public Class FrmSilaSyncCenter
             If IsDisposed Then Return
             Bind(snapshot)
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(
                 ex, "FrmSilaSyncCenter.RefreshAllAsync",
                 "تعذر قراءة الطابور: " & ex.Message)
         Finally

@@ -29,9 +29,9 @@ Partial Public Class FrmSilaSyncCenter
         ' stops here with a status message and no dialog.
         Try
             connString = OBJ.SQLconn.ConnectionString
-            empNo = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+            empNo = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerMessage(
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(
                 "تعذر فتح المقارنة: " & ex.Message,
                 "تعذر فتح المقارنة. أعد المحاولة.")
             Return
@@ -109,11 +109,11 @@ Partial Public Class FrmSilaSyncCenter
             Await Task.Run(action)
             StatusLabel.Text = success
         Catch ex As UnauthorizedAccessException
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmSilaSyncCenter.RunAction", ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmSilaSyncCenter.RunAction", ex.Message)
         Catch ex As InvalidOperationException
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmSilaSyncCenter.RunAction", ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmSilaSyncCenter.RunAction", ex.Message)
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerMessage("تعذر التنفيذ: " & ex.Message,
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage("تعذر التنفيذ: " & ex.Message,
                 "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmSilaErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex,

@@ -89,9 +89,9 @@ Partial Public Class FrmSilaSyncCenter
             ' If this throws, _service stays Nothing and the status line shows the failure.
             ' Filters, commands and the timer are still prepared afterwards.
             _service = New SilaWebSyncCenterService(
-                TelvaBexModule.OBJ.SQLconn.ConnectionString, SilaWorkspaceAuthorizationService.CurrentUserNumber())
+                TelvaBexModule.OBJ.SQLconn.ConnectionString, VelratoWorkspaceAuthorizationService.CurrentUserNumber())
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex,
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex,
                 "FrmSilaSyncCenter.FrmSilaSyncCenter_Load", "تعذر تجهيز مركز المزامنة: " & ex.Message)
         End Try
         PrepareFilters()

@@ -49,7 +49,7 @@ Public Class FrmSilaSyncRequestEditor
         Try
             Bind(_service.Details(_id))
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, NameOf(FrmSilaSyncRequestEditor) & ".FrmSilaSyncRequestEditor_Load", "تعذر قراءة الطلب: " & ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, NameOf(FrmSilaSyncRequestEditor) & ".FrmSilaSyncRequestEditor_Load", "تعذر قراءة الطلب: " & ex.Message)
         End Try
     End Sub
 
@@ -213,13 +213,13 @@ Public Class FrmSilaSyncRequestEditor
             DialogResult = DialogResult.OK
             Close()
         Catch unauthorized As UnauthorizedAccessException
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(unauthorized, NameOf(FrmSilaSyncRequestEditor) & ".SendButton_Click", unauthorized.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(unauthorized, NameOf(FrmSilaSyncRequestEditor) & ".SendButton_Click", unauthorized.Message)
         Catch operation As InvalidOperationException
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(operation, NameOf(FrmSilaSyncRequestEditor) & ".SendButton_Click", operation.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(operation, NameOf(FrmSilaSyncRequestEditor) & ".SendButton_Click", operation.Message)
         Catch ex As Exception
             ' Unexpected failures also open the error details window. Access and state errors only
             ' update the status line.
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerMessage("تعذر الإرسال: " & ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage("تعذر الإرسال: " & ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, NameOf(FrmSilaSyncRequestEditor) & ".SendButton_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
@@ -235,7 +235,7 @@ Public Class FrmSilaSyncRequestEditor
             Clipboard.SetText(_service.CopyForSupport(_id))
             StatusLabel.Text = "نُسخ نص الخطأ للدعم (بلا محتوى المستند)."
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, NameOf(FrmSilaSyncRequestEditor) & ".CopyButton_Click", "تعذر النسخ: " & ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, NameOf(FrmSilaSyncRequestEditor) & ".CopyButton_Click", "تعذر النسخ: " & ex.Message)
         End Try
     End Sub
 
@@ -245,7 +245,7 @@ Public Class FrmSilaSyncRequestEditor
 
     Private Sub FrmSilaSyncRequestEditor_KeyDown(sender As Object, e As KeyEventArgs) Handles MyBase.KeyDown
         ' Only a plain Esc closes the form, and only when SilaEscClose.ShouldClose agrees.
-        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Close()
         End If

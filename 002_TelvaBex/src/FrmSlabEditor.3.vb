@@ -26,11 +26,11 @@ Partial Public Class FrmSlabEditor
     Private Sub FrmSlabEditor_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' Only the length box gets the tint, 18% of the way from the window colour to the success
         ' colour, so the first entry field stands out.
-        SilaWorkspaceThemeHelper.ApplySemanticBackground(
+        VelratoWorkspaceThemeHelper.ApplySemanticBackground(
             LengthEditor,
-            SilaWorkspaceThemeHelper.Blend(
-                SilaWorkspaceThemeHelper.WindowColor,
-                SilaWorkspaceThemeHelper.SuccessColor,
+            VelratoWorkspaceThemeHelper.Blend(
+                VelratoWorkspaceThemeHelper.WindowColor,
+                VelratoWorkspaceThemeHelper.SuccessColor,
                 0.18F))
     End Sub
 
@@ -175,7 +175,7 @@ Partial Public Class FrmSlabEditor
 
         PackStatusLabel.Text = "الحزمة الحالية: " & pack &
             " — غير مباع: " & unsoldCount.ToString(CultureInfo.InvariantCulture) &
-            " لوح (" & SilaSlabAreaLogic.FormatArea(area) &
+            " لوح (" & VelratoSlabAreaLogic.FormatArea(area) &
             " م²) — مباع: " & soldCount.ToString(CultureInfo.InvariantCulture)
     End Sub
 
@@ -198,8 +198,8 @@ Partial Public Class FrmSlabEditor
         Dim value = ReadEditorDecimal(editor)
         ' Only values the area logic treats as centimetres are rewritten in metres. The status
         ' line shows both, e.g. "حُوِّل 250 سم إلى 2.50 م".
-        If SilaSlabAreaLogic.IsCentimeterValue(value) Then
-            Dim metres = SilaSlabAreaLogic.ToMeters(value)
+        If VelratoSlabAreaLogic.IsCentimeterValue(value) Then
+            Dim metres = VelratoSlabAreaLogic.ToMeters(value)
             editor.EditValue = metres
             StatusLabel.Text = "حُوِّل " & value.ToString("0.##", CultureInfo.InvariantCulture) &
                 " سم إلى " & metres.ToString("0.00", CultureInfo.InvariantCulture) & " م"
@@ -240,7 +240,7 @@ Partial Public Class FrmSlabEditor
     ''' </summary>
     Private Function AllowMutation(deleting As Boolean) As Boolean
         If FrmItem.IsItemChildMutationAllowed(
-            SilaWorkspaceAuthorizationService.CurrentUserNumber(),
+            VelratoWorkspaceAuthorizationService.CurrentUserNumber(),
             UserDr,
             deleting) Then
             Return True
@@ -374,16 +374,16 @@ Partial Public Class FrmSlabEditor
 
         Dim lengthM = ReadEditorDecimal(LengthEditor)
         Dim widthM = ReadEditorDecimal(WidthEditor)
-        Dim area = SilaSlabAreaLogic.Area(lengthM, widthM)
+        Dim area = VelratoSlabAreaLogic.Area(lengthM, widthM)
 
         Using form As New FrmBarcodeCreator
             form.MinimizeBox = False
             form.TempBarcode = barcode
             form.TempTitel = _companyTitle
             form.TempText1 = _itemName
-            form.TempText2 = SilaSlabAreaLogic.ToMeters(lengthM).ToString("0.00", CultureInfo.InvariantCulture) &
-                " × " & SilaSlabAreaLogic.ToMeters(widthM).ToString("0.00", CultureInfo.InvariantCulture) &
-                " = " & SilaSlabAreaLogic.FormatArea(area)
+            form.TempText2 = VelratoSlabAreaLogic.ToMeters(lengthM).ToString("0.00", CultureInfo.InvariantCulture) &
+                " × " & VelratoSlabAreaLogic.ToMeters(widthM).ToString("0.00", CultureInfo.InvariantCulture) &
+                " = " & VelratoSlabAreaLogic.FormatArea(area)
             form.ShowDialog(Me)
         End Using
     End Sub

@@ -24,7 +24,7 @@ Partial Public Class FrmSlabEditor
             FrmReportsDesigner.ApplyLayoutFromXmlBytes(rpt, layout)
             rpt.Name = RptSlabItemStatement.LayoutKey
             rpt.Bind(statement, _companyTitle, _companyAddress, Convert.ToString(UserCaption, Globalization.CultureInfo.CurrentCulture))
-            SilaReportBranding.ApplyFooter(rpt)
+            VelratoReportBranding.ApplyFooter(rpt)
             ' The document is generated after binding and the footer, so the pages show both.
             rpt.CreateDocument()
             Return rpt

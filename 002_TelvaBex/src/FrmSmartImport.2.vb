@@ -61,7 +61,7 @@ Partial Public Class FrmSmartImport
 
     Public Sub New()
         ' The default profile is the item import with an empty context that PrepareContext fills.
-        Me.New(New VelratoItemImportProfile, New VelratoImportHostContext)
+        Me.New(New SilaItemImportProfile, New VelratoImportHostContext)
     End Sub
 
     Public Sub New(profile As SilaImportProfile, context As VelratoImportHostContext)

@@ -262,7 +262,7 @@ Partial Public Class FrmSmartImport
 
     Private Sub AutoShowGroupsForNewItems()
         If _shownGroups.Count > 0 OrElse _engine.Profile.OptionalGroups().Count = 0 Then Exit Sub
-        If _engine.Preview.CountOf(VelratoImportNewValueKind.Item) > 0 Then SetGroupsShown(True, True)
+        If _engine.Preview.CountOf(SilaImportNewValueKind.Item) > 0 Then SetGroupsShown(True, True)
     End Sub
 
 #End Region
@@ -415,10 +415,10 @@ Partial Public Class FrmSmartImport
             tint = Color.FromArgb(255, 236, 179)                ' خلية بها تنبيه: تلوين ضعيف
         Else
             Select Case row.Status
-                Case VelratoImportRowStatus.Error, VelratoImportRowStatus.Failed : tint = Color.FromArgb(255, 235, 238)
-                Case VelratoImportRowStatus.Warning : tint = Color.FromArgb(255, 248, 225)
-                Case VelratoImportRowStatus.Skipped : tint = Color.FromArgb(236, 239, 241)
-                Case VelratoImportRowStatus.Saved : tint = Color.FromArgb(232, 245, 233)
+                Case SilaImportRowStatus.Error, SilaImportRowStatus.Failed : tint = Color.FromArgb(255, 235, 238)
+                Case SilaImportRowStatus.Warning : tint = Color.FromArgb(255, 248, 225)
+                Case SilaImportRowStatus.Skipped : tint = Color.FromArgb(236, 239, 241)
+                Case SilaImportRowStatus.Saved : tint = Color.FromArgb(232, 245, 233)
             End Select
         End If
         ' Rows whose status has no colour keep the default appearance.

@@ -430,7 +430,7 @@ Partial Public Class FrmSmartImport
             If text <> "" Then Exit For
             Threading.Thread.Sleep(80)
         Next
-        Dim cells = SilaImportClipboardParser.Parse(text)
+        Dim cells = VelratoImportClipboardParser.Parse(text)
         ' Empty clipboard text after all retries ends here with a message, not an error.
         If cells.Count = 0 Then
             XtraMessageBox.Show("لا توجد بيانات في الحافظة. انسخ الخلايا من إكسل ثم اضغط لصق.",

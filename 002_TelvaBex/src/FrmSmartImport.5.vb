@@ -116,7 +116,7 @@ Partial Public Class FrmSmartImport
             Case Keys.Escape
                 ' Only a bare Escape closes. During a save, CloseFromEsc asks to stop the save
                 ' instead.
-                If e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+                If e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
                     e.Handled = True
                     CloseFromEsc()
                 End If
@@ -218,7 +218,7 @@ Partial Public Class FrmSmartImport
         link.Component = GridControl1
         SilaGridPrint.PrepareRightToLeft(link)
         link.RightToLeftLayout = True
-        SilaReportFrame.Apply(link, BuildPrintFrame())
+        VelratoReportFrame.Apply(link, BuildPrintFrame())
         ps.ExportOptions.PrintPreview.DefaultFileName = Text
         link.CreateDocument()
         With FrmReport
@@ -339,7 +339,7 @@ Partial Public Class FrmSmartImport
         FillNewValues()
         ' Column widths are recalculated after the data refresh, since content can change the
         ' layout.
-        SilaGridFillWidthHelper.Apply(GridView1, colError, False)
+        VelratoGridFillWidthHelper.Apply(GridView1, colError, False)
     End Sub
 
     Private Sub UpdateSummary()
@@ -453,7 +453,7 @@ Partial Public Class FrmSmartImport
     ''' form size.
     ''' </summary>
     Private Sub GridView1_Layout(sender As Object, e As EventArgs) Handles GridControl1.Resize
-        SilaGridFillWidthHelper.Apply(GridView1, colError, False)
+        VelratoGridFillWidthHelper.Apply(GridView1, colError, False)
     End Sub
 
 #End Region

@@ -135,7 +135,7 @@ Public Class FrmSmartImportMapping
         ' Data rows start after the header row index and exclude SkipRows and blank rows.
         For i = _plan.Detection.HeaderRowIndex + 1 To _plan.Cells.Count - 1
             If _plan.SkipRows.Contains(i) Then Continue For
-            If Not SilaImportClipboardParser.IsBlankRow(_plan.Cells(i)) Then rows.Add(i)
+            If Not VelratoImportClipboardParser.IsBlankRow(_plan.Cells(i)) Then rows.Add(i)
         Next
         Return rows
     End Function
@@ -165,11 +165,11 @@ Public Class FrmSmartImportMapping
         Dim dt As Date
         Dim b As Boolean
         For Each v In values
-            If SilaImportValueParser.TryParseDecimal(v, d) Then
+            If VelratoImportValueParser.TryParseDecimal(v, d) Then
                 nums += 1
-            ElseIf SilaImportValueParser.TryParseDate(v, "", dt) Then
+            ElseIf VelratoImportValueParser.TryParseDate(v, "", dt) Then
                 dates += 1
-            ElseIf SilaImportValueParser.TryParseYesNo(v, b) Then
+            ElseIf VelratoImportValueParser.TryParseYesNo(v, b) Then
                 yesNo += 1
             End If
         Next
@@ -362,7 +362,7 @@ Public Class FrmSmartImportMapping
 
         ' Only a bare Escape closes the dialog, and only when SilaEscClose.ShouldClose allows it.
         If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso
-           SilaEscClose.ShouldClose(Me) Then
+           VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             DialogResult = DialogResult.Cancel
             Close()

@@ -8,7 +8,7 @@ Partial Public Class FrmStoreAccountPrice
     Private groupMode As Object = DBNull.Value
 
     Public Shared Sub Run(owner As Form, repository As VelratoStoreRepository, account As Long)
-        SilaStoreAvailability.RequireAvailable()
+        VelratoStoreAvailability.RequireAvailable()
         If Not repository.CanEditAccountPrice(account) Then Throw New InvalidOperationException("تهيئة المتجر أو صلاحية الحساب غير متاحة.")
         Using form As New FrmStoreAccountPrice()
             form.repo = repository
@@ -65,7 +65,7 @@ Partial Public Class FrmStoreAccountPrice
     End Sub
 
     Private Sub FrmStoreAccountPrice_KeyDown(sender As Object, e As KeyEventArgs) Handles MyBase.KeyDown
-        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Close()
         End If

@@ -7,7 +7,7 @@ Public Class FrmStoreBulk
 
     '''<summary>تفتح نافذة الإدارة الجماعية بعد التحقق من توفير المتجر وصلاحيات التعديل.</summary>
     Public Shared Sub Run(owner As Form, repository As VelratoStoreRepository)
-        SilaStoreAvailability.RequireAvailable()
+        VelratoStoreAvailability.RequireAvailable()
         Using connection = repository.Open()
             repository.Demand(connection, Nothing, "ChStorePublish")
             repository.Demand(connection, Nothing, "ChStorePrices")
@@ -106,7 +106,7 @@ Public Class FrmStoreBulk
     End Sub
 
     Private Sub FrmStoreBulk_KeyDown(sender As Object, e As KeyEventArgs) Handles MyBase.KeyDown
-        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Close()
         End If

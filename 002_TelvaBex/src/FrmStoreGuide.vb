@@ -16,7 +16,7 @@ Public Class FrmStoreGuide
     ''' يعرض دليل المتجر؛ يعترض الدخول إذا غاب ملف الدليل.
     ''' </summary>
     Public Shared Sub Run(owner As Form)
-        SilaStoreAvailability.RequireAvailable()
+        VelratoStoreAvailability.RequireAvailable()
 
         ' Resolved against the install folder, not the working directory, so starting from a
         ' shortcut elsewhere still finds the guide.
@@ -40,14 +40,14 @@ Public Class FrmStoreGuide
             Clipboard.SetText(GuideText.Text)
             StatusLabel.Text = "نُسخ الدليل."
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmStoreGuide.CopyButton_Click", "تعذر النسخ: " & ex.Message)
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmStoreGuide.CopyButton_Click", "تعذر النسخ: " & ex.Message)
         End Try
     End Sub
 
     ' Esc يغلق النافذة.
     Private Sub FrmStoreGuide_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         ' KeyPreview lets Esc reach the form even while the memo has focus.
-        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Close()
         End If

@@ -20,7 +20,7 @@ Public Class FrmStoreHealth
     Public Shared Sub Run(owner As Form, repository As VelratoStoreRepository, page As Integer)
         ' These checks run before the form is built and outside Act, so any exception from them
         ' reaches the caller.
-        SilaStoreAvailability.RequireAvailable()
+        VelratoStoreAvailability.RequireAvailable()
         Using connection = repository.Open()
             repository.Demand(connection, Nothing, "ChStoreSettings")
         End Using
@@ -123,7 +123,7 @@ Public Class FrmStoreHealth
     End Sub
 
     Private Sub FrmStoreHealth_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
-        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Close()
             Return

@@ -14,7 +14,7 @@ Public Class FrmStoreImages
     Private item As Long
 
     Public Shared Sub Run(owner As Form, repository As VelratoStoreRepository, itemID As Long)
-        SilaStoreAvailability.RequireAvailable()
+        VelratoStoreAvailability.RequireAvailable()
         If itemID <= 0 Then Throw New InvalidOperationException("احفظ الصنف أولًا")
 
         Using conn As SqlConnection = repository.Open()
@@ -169,7 +169,7 @@ Public Class FrmStoreImages
     End Sub
 
     Private Sub FrmStoreImages_KeyDown(sender As Object, e As KeyEventArgs) Handles MyBase.KeyDown
-        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Me.Close()
         End If

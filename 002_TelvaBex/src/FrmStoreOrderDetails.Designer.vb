@@ -57,24 +57,24 @@ Partial Class FrmStoreOrderDetails
         '
         'HeaderLabel
         '
-        VelratoStoreChrome.ConfigureHeader(Me.HeaderLabel, "HeaderLabel", "المتجر الإلكتروني | تفاصيل الطلب")
+        SilaStoreChrome.ConfigureHeader(Me.HeaderLabel, "HeaderLabel", "المتجر الإلكتروني | تفاصيل الطلب")
         '
         'DescriptionLabel
         '
-        VelratoStoreChrome.ConfigureDescription(Me.DescriptionLabel, "DescriptionLabel", "بيانات الطلب الأصلي كما أرسله المتجر؛ راجع الفاتورة المحفوظة قبل الاعتماد.")
+        SilaStoreChrome.ConfigureDescription(Me.DescriptionLabel, "DescriptionLabel", "بيانات الطلب الأصلي كما أرسله المتجر؛ راجع الفاتورة المحفوظة قبل الاعتماد.")
         '
         'Body
         '
-        VelratoStoreChrome.ConfigureBody(Me.Body, "Body")
+        SilaStoreChrome.ConfigureBody(Me.Body, "Body")
         '
         'OrderGroup
         '
         Dim orderHeights() As Integer = New Integer() {34, 34, 34, 34, 34, 52}
-        VelratoStoreChrome.ConfigureGroup(Me.OrderGroup, "OrderGroup", "الطلب والعميل", orderHeights)
+        SilaStoreChrome.ConfigureGroup(Me.OrderGroup, "OrderGroup", "الطلب والعميل", orderHeights)
         '
         'OrderFields
         '
-        VelratoStoreChrome.ConfigurePairs(Me.OrderFields, "OrderFields", 2, 120, orderHeights)
+        SilaStoreChrome.ConfigurePairs(Me.OrderFields, "OrderFields", 2, 120, orderHeights)
         '
         'Fields
         '
@@ -100,48 +100,48 @@ Partial Class FrmStoreOrderDetails
         '
         'Placement
         '
-        VelratoStoreChrome.PlaceField(Me.OrderFields, "الطلب :", Me.OrderValue, 0, 0, 1)
-        VelratoStoreChrome.PlaceField(Me.OrderFields, "العميل :", Me.CustomerValue, 1, 0, 1)
-        VelratoStoreChrome.PlaceField(Me.OrderFields, "الهاتف :", Me.PhoneValue, 0, 1, 1)
-        VelratoStoreChrome.PlaceField(Me.OrderFields, "مرجع الدفع :", Me.PaymentValue, 1, 1, 1)
-        VelratoStoreChrome.PlaceField(Me.OrderFields, "الشحن :", Me.ShippingValue, 0, 2, 1)
-        VelratoStoreChrome.PlaceField(Me.OrderFields, "الخصم :", Me.DiscountValue, 1, 2, 1)
-        VelratoStoreChrome.PlaceField(Me.OrderFields, "الإجمالي الأصلي :", Me.TotalValue, 0, 3, 1)
-        VelratoStoreChrome.PlaceField(Me.OrderFields, "عدد الأصناف :", Me.LinesCountValue, 1, 3, 1)
-        VelratoStoreChrome.PlaceField(Me.OrderFields, "عنوان التوصيل :", Me.AddressValue, 0, 4, 2)
+        SilaStoreChrome.PlaceField(Me.OrderFields, "الطلب :", Me.OrderValue, 0, 0, 1)
+        SilaStoreChrome.PlaceField(Me.OrderFields, "العميل :", Me.CustomerValue, 1, 0, 1)
+        SilaStoreChrome.PlaceField(Me.OrderFields, "الهاتف :", Me.PhoneValue, 0, 1, 1)
+        SilaStoreChrome.PlaceField(Me.OrderFields, "مرجع الدفع :", Me.PaymentValue, 1, 1, 1)
+        SilaStoreChrome.PlaceField(Me.OrderFields, "الشحن :", Me.ShippingValue, 0, 2, 1)
+        SilaStoreChrome.PlaceField(Me.OrderFields, "الخصم :", Me.DiscountValue, 1, 2, 1)
+        SilaStoreChrome.PlaceField(Me.OrderFields, "الإجمالي الأصلي :", Me.TotalValue, 0, 3, 1)
+        SilaStoreChrome.PlaceField(Me.OrderFields, "عدد الأصناف :", Me.LinesCountValue, 1, 3, 1)
+        SilaStoreChrome.PlaceField(Me.OrderFields, "عنوان التوصيل :", Me.AddressValue, 0, 4, 2)
         Me.NoteValue.Name = "NoteValue"
         Me.NoteValue.Properties.ReadOnly = True
         Me.NoteValue.Properties.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
-        VelratoStoreChrome.PlaceField(Me.OrderFields, "ملاحظات العميل :", Me.NoteValue, 0, 5, 2)
+        SilaStoreChrome.PlaceField(Me.OrderFields, "ملاحظات العميل :", Me.NoteValue, 0, 5, 2)
         Me.OrderGroup.Controls.Add(Me.OrderFields)
         '
         'LinesGroup
         '
-        VelratoStoreChrome.ConfigureGroup(Me.LinesGroup, "LinesGroup", "الأصناف: سعر الطلب والسعر الحالي بعملة الطلب", Nothing)
+        SilaStoreChrome.ConfigureGroup(Me.LinesGroup, "LinesGroup", "الأصناف: سعر الطلب والسعر الحالي بعملة الطلب", Nothing)
         '
         'LinesGrid
         '
-        VelratoStoreChrome.ConfigureGrid(Me.LinesGrid, Me.LinesView, "LinesGrid", "LinesView", "")
-        VelratoStoreChrome.AddColumn(Me.LinesView, Me.ColItemID, "ColItemID", "ItemID", "رقم الصنف", 90, True)
-        VelratoStoreChrome.AddColumn(Me.LinesView, Me.ColItemName, "ColItemName", "ItemName", "الصنف", 260, True)
-        VelratoStoreChrome.AddColumn(Me.LinesView, Me.ColQuantity, "ColQuantity", "Quantity", "الكمية", 90, True)
-        VelratoStoreChrome.AddColumn(Me.LinesView, Me.ColOrderPrice, "ColOrderPrice", "OrderPrice", "سعر الطلب", 120, True)
-        VelratoStoreChrome.AddColumn(Me.LinesView, Me.ColCurrentPrice, "ColCurrentPrice", "CurrentPrice", "السعر الحالي", 140, True)
+        SilaStoreChrome.ConfigureGrid(Me.LinesGrid, Me.LinesView, "LinesGrid", "LinesView", "")
+        SilaStoreChrome.AddColumn(Me.LinesView, Me.ColItemID, "ColItemID", "ItemID", "رقم الصنف", 90, True)
+        SilaStoreChrome.AddColumn(Me.LinesView, Me.ColItemName, "ColItemName", "ItemName", "الصنف", 260, True)
+        SilaStoreChrome.AddColumn(Me.LinesView, Me.ColQuantity, "ColQuantity", "Quantity", "الكمية", 90, True)
+        SilaStoreChrome.AddColumn(Me.LinesView, Me.ColOrderPrice, "ColOrderPrice", "OrderPrice", "سعر الطلب", 120, True)
+        SilaStoreChrome.AddColumn(Me.LinesView, Me.ColCurrentPrice, "ColCurrentPrice", "CurrentPrice", "السعر الحالي", 140, True)
         Me.LinesGroup.Controls.Add(Me.LinesGrid)
         Me.Body.Controls.Add(Me.LinesGroup)
         Me.Body.Controls.Add(Me.OrderGroup)
         '
         'StatusLabel
         '
-        VelratoStoreChrome.ConfigureStatus(Me.StatusLabel, "StatusLabel", "")
+        SilaStoreChrome.ConfigureStatus(Me.StatusLabel, "StatusLabel", "")
         '
         'Commands
         '
-        VelratoStoreChrome.ConfigureRail(Me.Commands, "Commands", New Control() {}, New Control() {})
+        SilaStoreChrome.ConfigureRail(Me.Commands, "Commands", New Control() {}, New Control() {})
         '
         'FrmStoreOrderDetails
         '
-        VelratoStoreChrome.ApplyFormIdentity(Me, "FrmStoreOrderDetails", "المتجر الإلكتروني | تفاصيل الطلب", New Size(940, 640), New Size(820, 560))
+        SilaStoreChrome.ApplyFormIdentity(Me, "FrmStoreOrderDetails", "المتجر الإلكتروني | تفاصيل الطلب", New Size(940, 640), New Size(820, 560))
         Me.Controls.Add(Me.Body)
         Me.Controls.Add(Me.StatusLabel)
         Me.Controls.Add(Me.Commands)

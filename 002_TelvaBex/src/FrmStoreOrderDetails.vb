@@ -45,7 +45,7 @@ Public Class FrmStoreOrderDetails
 
     Private Sub Fill()
         ' Throws when the inbox has no row for the request; the Load handler shows the failure.
-        Dim order = VelratoStoreOrders.Parse(CStr(repo.Read("SELECT Payload FROM velrato_store.Inbox WHERE RequestID=@id", "@id", request).Rows(0)("Payload")))
+        Dim order = SilaStoreOrders.Parse(CStr(repo.Read("SELECT Payload FROM velrato_store.Inbox WHERE RequestID=@id", "@id", request).Rows(0)("Payload")))
         Dim customer = DirectCast(order("customer"), Newtonsoft.Json.Linq.JObject)
         OrderValue.Text = CStr(order("order_id"))
         CustomerValue.Text = CStr(customer("name"))

@@ -15,7 +15,7 @@ Public Class FrmStoreOrders
     Public Shared Sub Run(owner As Form, repository As VelratoStoreRepository)
         ' Availability and the permission check run before the form is built. The connection is
         ' closed before the dialog opens.
-        SilaStoreAvailability.RequireAvailable()
+        VelratoStoreAvailability.RequireAvailable()
 
         Using connection = repository.Open()
             repository.Demand(connection, Nothing, "ChStoreOrders")
@@ -36,7 +36,7 @@ Public Class FrmStoreOrders
     End Sub
 
     Private Sub FrmStoreOrders_KeyDown(sender As Object, e As KeyEventArgs) Handles MyBase.KeyDown
-        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Close()
         End If

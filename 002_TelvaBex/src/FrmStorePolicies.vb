@@ -12,7 +12,7 @@ Public Class FrmStorePolicies
     Private loading As Boolean
 
     Public Shared Sub Run(owner As Form, repository As VelratoStoreRepository, Optional accountID As Long = 0)
-        SilaStoreAvailability.RequireAvailable()
+        VelratoStoreAvailability.RequireAvailable()
         ' The permission check runs before the form is built. The connection is closed as soon as
         ' it passes.
         Using conn = repository.Open()
@@ -135,7 +135,7 @@ Public Class FrmStorePolicies
     End Sub
 
     Private Sub FrmStorePolicies_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
-        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso SilaEscClose.ShouldClose(Me) Then
+        If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Close()
         End If

@@ -72,15 +72,15 @@ Partial Class FrmStoreSetupWizard
         ' 
         ' HeaderLabel
         ' 
-        VelratoStoreChrome.ConfigureHeader(HeaderLabel, "HeaderLabel", "المتجر الإلكتروني | تهيئة المتجر")
+        SilaStoreChrome.ConfigureHeader(HeaderLabel, "HeaderLabel", "المتجر الإلكتروني | تهيئة المتجر")
         ' 
         ' DescriptionLabel
         ' 
-        VelratoStoreChrome.ConfigureDescription(DescriptionLabel, "DescriptionLabel", "ثلاث خطوات: الدفاتر والمخزن والحساب، ثم الربط بالمتجر بلصق واحد واختبار حقيقي، ثم الأصناف المنشورة.")
+        SilaStoreChrome.ConfigureDescription(DescriptionLabel, "DescriptionLabel", "ثلاث خطوات: الدفاتر والمخزن والحساب، ثم الربط بالمتجر بلصق واحد واختبار حقيقي، ثم الأصناف المنشورة.")
         ' 
         ' Body
         ' 
-        VelratoStoreChrome.ConfigureBody(Body, "Body")
+        SilaStoreChrome.ConfigureBody(Body, "Body")
         ' 
         ' Steps
         ' 
@@ -89,15 +89,15 @@ Partial Class FrmStoreSetupWizard
         ' 
         ' BooksPage
         ' 
-        VelratoStoreChrome.ConfigurePage(BooksPage, "BooksPage", "1. الدفاتر والمخزن والحساب", "TabBooksSvg", resources)
+        SilaStoreChrome.ConfigurePage(BooksPage, "BooksPage", "1. الدفاتر والمخزن والحساب", "TabBooksSvg", resources)
         ' 
         ' ConnectionPage
         ' 
-        VelratoStoreChrome.ConfigurePage(ConnectionPage, "ConnectionPage", "2. الربط بالمتجر", "TabConnectionSvg", resources)
+        SilaStoreChrome.ConfigurePage(ConnectionPage, "ConnectionPage", "2. الربط بالمتجر", "TabConnectionSvg", resources)
         ' 
         ' ItemsPage
         ' 
-        VelratoStoreChrome.ConfigurePage(ItemsPage, "ItemsPage", "3. الأصناف المنشورة", "TabItemsSvg", resources)
+        SilaStoreChrome.ConfigurePage(ItemsPage, "ItemsPage", "3. الأصناف المنشورة", "TabItemsSvg", resources)
         ' 
         ' Steps
         ' 
@@ -107,46 +107,46 @@ Partial Class FrmStoreSetupWizard
         ' BooksGroup
         ' 
         Dim booksRows As Integer() = {34, 34, 34, 52}
-        VelratoStoreChrome.ConfigureGroup(BooksGroup, "BooksGroup", "ما يحتاجه طلب المتجر في سيلا (عرض سعر يعتمده الموظف)", booksRows)
+        SilaStoreChrome.ConfigureGroup(BooksGroup, "BooksGroup", "ما يحتاجه طلب المتجر في سيلا (عرض سعر يعتمده الموظف)", booksRows)
         ' 
         ' BooksGrid
         ' 
-        VelratoStoreChrome.ConfigurePairs(BooksGrid, "BooksGrid", 2, 130, booksRows)
+        SilaStoreChrome.ConfigurePairs(BooksGrid, "BooksGrid", 2, 130, booksRows)
         ' 
         ' StoreChoice
         ' 
         StoreChoice.Name = "StoreChoice"
-        VelratoStoreChrome.PlaceField(BooksGrid, "مخزن المتجر :", StoreChoice, 0, 0, 1)
+        SilaStoreChrome.PlaceField(BooksGrid, "مخزن المتجر :", StoreChoice, 0, 0, 1)
         ' 
         ' SalesChoice
         ' 
         SalesChoice.Name = "SalesChoice"
-        VelratoStoreChrome.PlaceField(BooksGrid, "دفتر المبيعات :", SalesChoice, 1, 0, 1)
+        SilaStoreChrome.PlaceField(BooksGrid, "دفتر المبيعات :", SalesChoice, 1, 0, 1)
         ' 
         ' PreliminaryChoice
         ' 
         PreliminaryChoice.Name = "PreliminaryChoice"
-        VelratoStoreChrome.PlaceField(BooksGrid, "دفتر المبدئيات :", PreliminaryChoice, 0, 1, 1)
+        SilaStoreChrome.PlaceField(BooksGrid, "دفتر المبدئيات :", PreliminaryChoice, 0, 1, 1)
         ' 
         ' GuestLookup
         ' 
         GuestLookup.Name = "GuestLookup"
-        VelratoStoreChrome.PlaceField(BooksGrid, "حساب ضيف المتجر :", GuestLookup, 1, 1, 1)
+        SilaStoreChrome.PlaceField(BooksGrid, "حساب ضيف المتجر :", GuestLookup, 1, 1, 1)
         ' 
         ' GuestPriceChoice
         ' 
         GuestPriceChoice.Name = "GuestPriceChoice"
-        VelratoStoreChrome.PlaceField(BooksGrid, "سعر الضيف :", GuestPriceChoice, 0, 2, 1)
+        SilaStoreChrome.PlaceField(BooksGrid, "سعر الضيف :", GuestPriceChoice, 0, 2, 1)
         ' 
         ' MemberPriceChoice
         ' 
         MemberPriceChoice.Name = "MemberPriceChoice"
-        VelratoStoreChrome.PlaceField(BooksGrid, "سعر المسجل :", MemberPriceChoice, 1, 2, 1)
+        SilaStoreChrome.PlaceField(BooksGrid, "سعر المسجل :", MemberPriceChoice, 1, 2, 1)
         ' 
         ' BooksNote
         ' 
-        VelratoStoreChrome.ConfigureNote(BooksNote, "BooksNote", "دفتر المبيعات يحدد حسابات الترحيل، فلا يُنشأ تلقائيًا. دفتر «مبدئيات المتجر» يُنشأ نسخةً منه عند الحاجة، وحساب «عملاء المتجر الإلكتروني» يُنشأ تحت حساب العملاء. لا يُنشأ شيء قبل «التالي» وتأكيدك.")
-        VelratoStoreChrome.PlaceWide(BooksGrid, BooksNote, 3)
+        SilaStoreChrome.ConfigureNote(BooksNote, "BooksNote", "دفتر المبيعات يحدد حسابات الترحيل، فلا يُنشأ تلقائيًا. دفتر «مبدئيات المتجر» يُنشأ نسخةً منه عند الحاجة، وحساب «عملاء المتجر الإلكتروني» يُنشأ تحت حساب العملاء. لا يُنشأ شيء قبل «التالي» وتأكيدك.")
+        SilaStoreChrome.PlaceWide(BooksGrid, BooksNote, 3)
         ' 
         ' BooksGroup
         ' 
@@ -159,11 +159,11 @@ Partial Class FrmStoreSetupWizard
         ' ConnectionGroup
         ' 
         Dim connectionRows As Integer() = {78, 34, 34, 34, 48, 64}
-        VelratoStoreChrome.ConfigureGroup(ConnectionGroup, "ConnectionGroup", "بيانات الربط من صفحة الموصل في لوحة المتجر", connectionRows)
+        SilaStoreChrome.ConfigureGroup(ConnectionGroup, "ConnectionGroup", "بيانات الربط من صفحة الموصل في لوحة المتجر", connectionRows)
         ' 
         ' ConnectionGrid
         ' 
-        VelratoStoreChrome.ConfigurePairs(ConnectionGrid, "ConnectionGrid", 2, 130, connectionRows)
+        SilaStoreChrome.ConfigurePairs(ConnectionGrid, "ConnectionGrid", 2, 130, connectionRows)
         ' 
         ' PasteBox
         ' 
@@ -171,38 +171,38 @@ Partial Class FrmStoreSetupWizard
         PasteBox.Properties.NullValuePrompt = "الصق هنا صفحة الموصل كما هي (Endpoint URL و Key ID و Signing secret)؛ تتوزع القيم الثلاث وحدها"
         PasteBox.Properties.NullValuePromptShowForEmptyValue = True
         PasteBox.Properties.ScrollBars = ScrollBars.Vertical
-        VelratoStoreChrome.PlaceField(ConnectionGrid, "النص الملصوق :", PasteBox, 0, 0, 2)
+        SilaStoreChrome.PlaceField(ConnectionGrid, "النص الملصوق :", PasteBox, 0, 0, 2)
         ' 
         ' EndpointEdit
         ' 
-        VelratoStoreChrome.ConfigureText(EndpointEdit, "EndpointEdit", "mystore.shop.example", True, False)
+        SilaStoreChrome.ConfigureText(EndpointEdit, "EndpointEdit", "mystore.shop.example", True, False)
         EndpointEdit.ToolTip = "اكتب نطاق متجرك فقط، ويكمل سيلا رابط الاستقبال وحده عند مغادرة الخانة."
-        VelratoStoreChrome.PlaceField(ConnectionGrid, "نطاق المتجر :", EndpointEdit, 0, 1, 2)
+        SilaStoreChrome.PlaceField(ConnectionGrid, "نطاق المتجر :", EndpointEdit, 0, 1, 2)
         ' 
         ' KeyEdit
         ' 
-        VelratoStoreChrome.ConfigureText(KeyEdit, "KeyEdit", "Key ID", True, False)
-        VelratoStoreChrome.PlaceField(ConnectionGrid, "معرف الموصل :", KeyEdit, 0, 2, 1)
+        SilaStoreChrome.ConfigureText(KeyEdit, "KeyEdit", "Key ID", True, False)
+        SilaStoreChrome.PlaceField(ConnectionGrid, "معرف الموصل :", KeyEdit, 0, 2, 1)
         ' 
         ' SecretEdit
         ' 
-        VelratoStoreChrome.ConfigureText(SecretEdit, "SecretEdit", "Signing secret", True, False)
+        SilaStoreChrome.ConfigureText(SecretEdit, "SecretEdit", "Signing secret", True, False)
         SecretEdit.Properties.UseSystemPasswordChar = True
-        VelratoStoreChrome.PlaceField(ConnectionGrid, "مفتاح التوقيع :", SecretEdit, 1, 2, 1)
+        SilaStoreChrome.PlaceField(ConnectionGrid, "مفتاح التوقيع :", SecretEdit, 1, 2, 1)
         ' 
         ' AllowLocalToggle
         ' 
-        VelratoStoreChrome.PlaceToggle(ConnectionGrid, AllowLocalToggle, "AllowLocalToggle", "متجر تجريبي على هذا الجهاز (http محلي فقط)", 0, 3)
+        SilaStoreChrome.PlaceToggle(ConnectionGrid, AllowLocalToggle, "AllowLocalToggle", "متجر تجريبي على هذا الجهاز (http محلي فقط)", 0, 3)
         ' 
         ' TestResultLabel
         ' 
-        VelratoStoreChrome.ConfigureNote(TestResultLabel, "TestResultLabel", "")
-        VelratoStoreChrome.PlaceWide(ConnectionGrid, TestResultLabel, 4)
+        SilaStoreChrome.ConfigureNote(TestResultLabel, "TestResultLabel", "")
+        SilaStoreChrome.PlaceWide(ConnectionGrid, TestResultLabel, 4)
         ' 
         ' ConnectionNote
         ' 
-        VelratoStoreChrome.ConfigureNote(ConnectionNote, "ConnectionNote", "يكفي نطاق متجرك ويكمل سيلا الرابط. في لوحة المتجر: الموصل (Desktop connector) ← «Generate / rotate secret» ← انسخ الصفحة كلها والصقها هنا. «اختبار الاتصال» يرسل رسالة اختبار موقّعة لا تغيّر شيئًا في المتجر. المفتاح يُحفظ مشفرًا على هذا الجهاز فقط.")
-        VelratoStoreChrome.PlaceWide(ConnectionGrid, ConnectionNote, 5)
+        SilaStoreChrome.ConfigureNote(ConnectionNote, "ConnectionNote", "يكفي نطاق متجرك ويكمل سيلا الرابط. في لوحة المتجر: الموصل (Desktop connector) ← «Generate / rotate secret» ← انسخ الصفحة كلها والصقها هنا. «اختبار الاتصال» يرسل رسالة اختبار موقّعة لا تغيّر شيئًا في المتجر. المفتاح يُحفظ مشفرًا على هذا الجهاز فقط.")
+        SilaStoreChrome.PlaceWide(ConnectionGrid, ConnectionNote, 5)
         ' 
         ' ConnectionGroup
         ' 
@@ -215,32 +215,32 @@ Partial Class FrmStoreSetupWizard
         ' ItemsGroup
         ' 
         Dim itemsRows As Integer() = {64, 34, 34, 52}
-        VelratoStoreChrome.ConfigureGroup(ItemsGroup, "ItemsGroup", "الأصناف المنشورة: سيلا مصدر الأصناف والأسعار والصور والمخزون", itemsRows)
+        SilaStoreChrome.ConfigureGroup(ItemsGroup, "ItemsGroup", "الأصناف المنشورة: سيلا مصدر الأصناف والأسعار والصور والمخزون", itemsRows)
         ' 
         ' ItemsGrid
         ' 
-        VelratoStoreChrome.ConfigurePairs(ItemsGrid, "ItemsGrid", 2, 130, itemsRows)
+        SilaStoreChrome.ConfigurePairs(ItemsGrid, "ItemsGrid", 2, 130, itemsRows)
         ' 
         ' ModeChoice
         ' 
         ModeChoice.Name = "ModeChoice"
         ModeChoice.Properties.Columns = 1
         ModeChoice.Properties.Items.AddRange(New DevExpress.XtraEditors.Controls.RadioGroupItem() {New DevExpress.XtraEditors.Controls.RadioGroupItem(1, "متجر جديد: لا توجد أصناف منشورة في المتجر بعد"), New DevExpress.XtraEditors.Controls.RadioGroupItem(2, "متجر قائم: أطابق الأصناف المنشورة فيه مع سيلا (ملف CSV)")})
-        VelratoStoreChrome.PlaceField(ItemsGrid, "حالة المتجر :", ModeChoice, 0, 0, 2)
+        SilaStoreChrome.PlaceField(ItemsGrid, "حالة المتجر :", ModeChoice, 0, 0, 2)
         ' 
         ' PublishedLabel
         ' 
-        VelratoStoreChrome.ConfigureValue(PublishedLabel, "PublishedLabel")
-        VelratoStoreChrome.PlaceField(ItemsGrid, "الأصناف المنشورة :", PublishedLabel, 0, 1, 2)
+        SilaStoreChrome.ConfigureValue(PublishedLabel, "PublishedLabel")
+        SilaStoreChrome.PlaceField(ItemsGrid, "الأصناف المنشورة :", PublishedLabel, 0, 1, 2)
         ' 
         ' MatchedCheck
         ' 
-        VelratoStoreChrome.PlaceCheck(ItemsGrid, MatchedCheck, "MatchedCheck", "تمت مطابقة الأصناف المنشورة في المتجر مع سيلا", 0, 2, 2)
+        SilaStoreChrome.PlaceCheck(ItemsGrid, MatchedCheck, "MatchedCheck", "تمت مطابقة الأصناف المنشورة في المتجر مع سيلا", 0, 2, 2)
         ' 
         ' ItemsNote
         ' 
-        VelratoStoreChrome.ConfigureNote(ItemsNote, "ItemsNote", "«إنهاء وتفعيل» يفحص كل الشروط، ويفعّل التكامل، ويطلب مزامنة الكتالوج كاملة. إن نقص شيء يبقى التكامل معطلًا ويظهر أول ما ينقص في سطر الحالة.")
-        VelratoStoreChrome.PlaceWide(ItemsGrid, ItemsNote, 3)
+        SilaStoreChrome.ConfigureNote(ItemsNote, "ItemsNote", "«إنهاء وتفعيل» يفحص كل الشروط، ويفعّل التكامل، ويطلب مزامنة الكتالوج كاملة. إن نقص شيء يبقى التكامل معطلًا ويظهر أول ما ينقص في سطر الحالة.")
+        SilaStoreChrome.PlaceWide(ItemsGrid, ItemsNote, 3)
         ' 
         ' ItemsGroup
         ' 
@@ -256,39 +256,39 @@ Partial Class FrmStoreSetupWizard
         ' 
         ' StatusLabel
         ' 
-        VelratoStoreChrome.ConfigureStatus(StatusLabel, "StatusLabel", "")
+        SilaStoreChrome.ConfigureStatus(StatusLabel, "StatusLabel", "")
         ' 
         ' NextButton
         ' 
-        VelratoStoreChrome.ConfigureCommand(NextButton, "NextButton", "التالي", "حفظ هذه الخطوة والانتقال إلى التالية", "NextSvg", resources, 130)
+        SilaStoreChrome.ConfigureCommand(NextButton, "NextButton", "التالي", "حفظ هذه الخطوة والانتقال إلى التالية", "NextSvg", resources, 130)
         ' 
         ' FinishButton
         ' 
-        VelratoStoreChrome.ConfigureCommand(FinishButton, "FinishButton", "إنهاء وتفعيل", "فحص الشروط وتفعيل التكامل وطلب مزامنة الكتالوج", "FinishSvg", resources, 130)
+        SilaStoreChrome.ConfigureCommand(FinishButton, "FinishButton", "إنهاء وتفعيل", "فحص الشروط وتفعيل التكامل وطلب مزامنة الكتالوج", "FinishSvg", resources, 130)
         ' 
         ' TestButton
         ' 
-        VelratoStoreChrome.ConfigureCommand(TestButton, "TestButton", "اختبار الاتصال", "إرسال رسالة اختبار موقّعة إلى المتجر لا تغيّر شيئًا فيه", "TestSvg", resources, 130)
+        SilaStoreChrome.ConfigureCommand(TestButton, "TestButton", "اختبار الاتصال", "إرسال رسالة اختبار موقّعة إلى المتجر لا تغيّر شيئًا فيه", "TestSvg", resources, 130)
         ' 
         ' ImportButton
         ' 
-        VelratoStoreChrome.ConfigureCommand(ImportButton, "ImportButton", "استيراد المطابقة", "استيراد ملف CSV بالأصناف المنشورة في المتجر القائم (ItemID,Published,GuestPrice,MemberPrice,Threshold)", "ImportSvg", resources, 130)
+        SilaStoreChrome.ConfigureCommand(ImportButton, "ImportButton", "استيراد المطابقة", "استيراد ملف CSV بالأصناف المنشورة في المتجر القائم (ItemID,Published,GuestPrice,MemberPrice,Threshold)", "ImportSvg", resources, 130)
         ' 
         ' BulkButton
         ' 
-        VelratoStoreChrome.ConfigureCommand(BulkButton, "BulkButton", "إدارة الأصناف", "نشر الأصناف وأسعارها وحد النفاد دفعة واحدة", "BulkSvg", resources, 130)
+        SilaStoreChrome.ConfigureCommand(BulkButton, "BulkButton", "إدارة الأصناف", "نشر الأصناف وأسعارها وحد النفاد دفعة واحدة", "BulkSvg", resources, 130)
         ' 
         ' BackButton
         ' 
-        VelratoStoreChrome.ConfigureCommand(BackButton, "BackButton", "السابق", "العودة إلى الخطوة السابقة", "BackSvg", resources, 130)
+        SilaStoreChrome.ConfigureCommand(BackButton, "BackButton", "السابق", "العودة إلى الخطوة السابقة", "BackSvg", resources, 130)
         ' 
         ' Commands
         ' 
-        VelratoStoreChrome.ConfigureRail(Commands, "Commands", New Control() {NextButton, FinishButton, TestButton, ImportButton, BulkButton}, New Control() {BackButton})
+        SilaStoreChrome.ConfigureRail(Commands, "Commands", New Control() {NextButton, FinishButton, TestButton, ImportButton, BulkButton}, New Control() {BackButton})
         ' 
         ' Me
         ' 
-        VelratoStoreChrome.ApplyFormIdentity(Me, "FrmStoreSetupWizard", "المتجر الإلكتروني | تهيئة المتجر", New Size(920, 540), New Size(900, 540))
+        SilaStoreChrome.ApplyFormIdentity(Me, "FrmStoreSetupWizard", "المتجر الإلكتروني | تهيئة المتجر", New Size(920, 540), New Size(900, 540))
         Controls.Add(Body)
         Controls.Add(StatusLabel)
         Controls.Add(Commands)

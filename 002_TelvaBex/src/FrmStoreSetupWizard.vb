@@ -255,9 +255,9 @@ Public Partial Class FrmStoreSetupWizard
     End Sub
 
     Private Function SaveBooks() As Boolean
-        Dim storeID = VelratoStoreDesktop.Selected(StoreChoice)
-        Dim salesID = VelratoStoreDesktop.Selected(SalesChoice)
-        Dim preliminaryID = VelratoStoreDesktop.Selected(PreliminaryChoice)
+        Dim storeID = SilaStoreDesktop.Selected(StoreChoice)
+        Dim salesID = SilaStoreDesktop.Selected(SalesChoice)
+        Dim preliminaryID = SilaStoreDesktop.Selected(PreliminaryChoice)
         Dim guestID = GuestLookup.SelectedID
         If storeID <= 0 Then Throw New InvalidOperationException("اختر مخزن المتجر.")
         If salesID <= 0 Then Throw New InvalidOperationException("اختر دفتر المبيعات النهائية.")
@@ -362,7 +362,7 @@ Public Partial Class FrmStoreSetupWizard
                                ' Empty secret field: fall back to the secret stored for this key
                                ' on this machine. Only InvalidOperationException is translated;
                                ' other errors reach Act as they are.
-                               secret = VelratoStoreSecrets.Read(repo.ConnectionString, key)
+                               secret = SilaStoreSecrets.Read(repo.ConnectionString, key)
                            Catch ex As InvalidOperationException
                                Throw New InvalidOperationException("الصق مفتاح التوقيع (Signing secret) للاختبار؛ لا يوجد مفتاح محفوظ لهذا الموصل على هذا الجهاز.")
                            End Try
@@ -385,7 +385,7 @@ Public Partial Class FrmStoreSetupWizard
             TestResultLabel.Text = outcome.Message
             StatusLabel.Text = If(outcome.Success, "الاتصال يعمل. اضغط «التالي» لحفظ بيانات الربط.", "لم ينجح الاتصال؛ صحح السبب الظاهر ثم أعد الاختبار.")
             ' A failure to record the test is reported but does not change testedOk.
-            Act(Sub() VelratoStoreDiagnostics.RecordTest(repo, outcome))
+            Act(Sub() SilaStoreDiagnostics.RecordTest(repo, outcome))
         Catch ex As Exception
             TestResultLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmStoreSetupWizard.TestButton_Click", "تعذر إجراء الاختبار: " & ex.Message)
         Finally
@@ -410,7 +410,7 @@ Public Partial Class FrmStoreSetupWizard
         If secret <> "" AndAlso secret.Length < 32 Then Throw New InvalidOperationException("مفتاح التوقيع غير صالح")
         ' Only the main server demands a stored or pasted secret. Other machines can save the
         ' connection without one.
-        If secret = "" AndAlso Not VelratoStoreSecrets.Exists(repo.ConnectionString, key) AndAlso My.Settings.IsMainServer Then
+        If secret = "" AndAlso Not SilaStoreSecrets.Exists(repo.ConnectionString, key) AndAlso My.Settings.IsMainServer Then
             Throw New InvalidOperationException("الصق مفتاح التوقيع (Signing secret)؛ يظهر مرة واحدة في صفحة المتجر بعد «Generate / rotate secret».")
         End If
         If Not testedOk AndAlso XtraMessageBox.Show(Me, "لم يُجرَّب الاتصال بنجاح بعد. حفظ بيانات الربط دون اختبار؟",
@@ -419,7 +419,7 @@ Public Partial Class FrmStoreSetupWizard
         ' typed or pasted.
         repo.SaveConnection(endpoint, key, AllowLocalToggle.IsOn)
         If secret <> "" Then
-            VelratoStoreSecrets.Save(repo.ConnectionString, key, secret)
+            SilaStoreSecrets.Save(repo.ConnectionString, key, secret)
             repo.Log("info", "setup", "secret_saved", "حُفظ مفتاح التوقيع على هذا الجهاز", Nothing)
             ' Clearing the field with parsing off fires ConnectionField_Changed, which resets
             ' testedOk, so saving again will ask to confirm an untested save.
@@ -441,7 +441,7 @@ Public Partial Class FrmStoreSetupWizard
         ' Row 2 holds MatchedCheck. It collapses to zero height for a new store, and the group
         ' height is recomputed from the same row heights.
         ItemsGrid.RowStyles(2).Height = If(matching, CSng(34), CSng(0))
-        ItemsGroup.Height = VelratoStoreChrome.GroupHeight(64, 34, If(matching, 34, 0), 52)
+        ItemsGroup.Height = SilaStoreChrome.GroupHeight(64, 34, If(matching, 34, 0), 52)
         Dim count = repo.Read("SELECT COUNT(*) FROM velrato_store.Product WHERE Published=1").Rows(0)(0)
         PublishedLabel.Text = Convert.ToString(count) & " صنف منشور في سيلا الآن" &
             If(matching, "", "، ويظهر في المتجر الجديد بعد المزامنة الأولى.")
@@ -462,7 +462,7 @@ Public Partial Class FrmStoreSetupWizard
     End Sub
 
     Private Sub BulkButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BulkButton.Click
-        Act(Sub() VelratoStoreDesktop.Bulk(Me, repo))
+        Act(Sub() SilaStoreDesktop.Bulk(Me, repo))
         SyncItemsStep()
     End Sub
 
@@ -490,7 +490,7 @@ Public Partial Class FrmStoreSetupWizard
         End If
         XtraMessageBox.Show(Me, "اكتملت التهيئة وفُعّل التكامل." & vbCrLf &
             "تبدأ المزامنة خلال 15 ثانية من خدمات سيلا على الجهاز الرئيسي." & vbCrLf & vbCrLf &
-            VelratoStoreDiagnostics.Summary(repo), "تهيئة المتجر",
+            SilaStoreDiagnostics.Summary(repo), "تهيئة المتجر",
             MessageBoxButtons.OK, MessageBoxIcon.Information)
         DialogResult = DialogResult.OK
         Close()

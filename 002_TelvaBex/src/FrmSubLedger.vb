@@ -74,7 +74,7 @@ Public Class FrmSubLedger
             TypeEditor.SelectedIndex = 0
             BindControlEditor()
 
-            Dim trackParty As Boolean = SilaPartyLinkService.Active()
+            Dim trackParty As Boolean = VelratoPartyLinkService.Active()
             ChGroupByParty.Visible = trackParty
             SilaReportDimensions.ApplyLayoutItem(ReportLayoutChGroupByParty, trackParty)
 
@@ -178,8 +178,8 @@ Public Class FrmSubLedger
 #Region "Grids"
 
     Private Sub BindAging(aging As DataTable)
-        If SilaPartyLinkService.Active() Then
-            SilaSubLedgerReportService.AttachPartyColumns(aging, SilaPartyLinkService.LeafOwnerMap(TelvaBexModule.OBJ.SQLconn.ConnectionString))
+        If VelratoPartyLinkService.Active() Then
+            SilaSubLedgerReportService.AttachPartyColumns(aging, VelratoPartyLinkService.LeafOwnerMap(TelvaBexModule.OBJ.SQLconn.ConnectionString))
         End If
         AgingGrid.DataSource = aging
         ApplyPartyGrouping(AgingView)
@@ -236,7 +236,7 @@ Public Class FrmSubLedger
     Private Sub ApplyPartyGrouping(view As GridView)
         ' Grouping by party needs both the checkbox and an active party link. The checkbox alone
         ' has no effect.
-        Dim trackParty As Boolean = ChGroupByParty.Checked AndAlso SilaPartyLinkService.Active()
+        Dim trackParty As Boolean = ChGroupByParty.Checked AndAlso VelratoPartyLinkService.Active()
         Dim partyColumn = view.Columns.ColumnByFieldName("PartyName")
         ' With party grouping on, PartyName becomes the outer group and ControlName the inner one.
         ' Otherwise ControlName is the only group.
@@ -416,7 +416,7 @@ Public Class FrmSubLedger
             Return
         End If
 
-        Dim source As String = SilaDocumentClassificationRuntime.DisplaySource(TelvaBexModule.OBJ.SQLconn.ConnectionString)
+        Dim source As String = VelratoDocumentClassificationRuntime.DisplaySource(TelvaBexModule.OBJ.SQLconn.ConnectionString)
         Dim dateFrom As Date = FromDate.DateTime.Date
         Dim asOf As Date = ToDate.DateTime.Date
         Dim treeCost As Long = CLng(TelvaBexModule.OBJ.ToDec(TreeCostID.Text, Nothing))
@@ -440,8 +440,8 @@ Public Class FrmSubLedger
             ' disposed controls, and the Finally block still clears _busy.
             If IsDisposed Then Return
 
-            If SilaPartyLinkService.Active() Then
-                SilaSubLedgerReportService.AttachPartyColumns(ledger, SilaPartyLinkService.LeafOwnerMap(source))
+            If VelratoPartyLinkService.Active() Then
+                SilaSubLedgerReportService.AttachPartyColumns(ledger, VelratoPartyLinkService.LeafOwnerMap(source))
             End If
             LedgerGrid.DataSource = ledger
             ApplyPartyGrouping(LedgerView)
@@ -470,7 +470,7 @@ Public Class FrmSubLedger
             ShowTabStatus()
             TelvaBexModule.SetUserHistory(0, 0, "عرض دفتر الأستاذ المساعد", dateFrom.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & " - " & asOf.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & " | حسابات: " & scope.Count)
         Catch ex As Exception
-            If Not IsDisposed Then StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmSubLedger.ShowReport", "تعذر تحميل التقرير: " & ex.Message)
+            If Not IsDisposed Then StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmSubLedger.ShowReport", "تعذر تحميل التقرير: " & ex.Message)
         Finally
             ' This runs even when the method returned early for a disposed form, so _busy never
             ' stays set.
@@ -484,7 +484,7 @@ Public Class FrmSubLedger
         ' stops this from overlapping ShowReport.
         If _busy OrElse _lastScope Is Nothing Then Return
 
-        Dim source As String = SilaDocumentClassificationRuntime.DisplaySource(TelvaBexModule.OBJ.SQLconn.ConnectionString)
+        Dim source As String = VelratoDocumentClassificationRuntime.DisplaySource(TelvaBexModule.OBJ.SQLconn.ConnectionString)
         ' Snapshot the last shown scope so that this run matches the ledger, summary and checks
         ' already bound.
         Dim scopeSnapshot = _lastScope
@@ -504,7 +504,7 @@ Public Class FrmSubLedger
             _agingStatus = AgingStatus(aging, asOfSnapshot)
             StatusLabel.Text = _agingStatus
         Catch ex As Exception
-            If Not IsDisposed Then StatusLabel.Text = SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmSubLedger.AgingBasisChanged", "تعذر حساب أعمار الديون: " & ex.Message)
+            If Not IsDisposed Then StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmSubLedger.AgingBasisChanged", "تعذر حساب أعمار الديون: " & ex.Message)
         Finally
             _busy = False
             If Not IsDisposed Then SetBusy(False)

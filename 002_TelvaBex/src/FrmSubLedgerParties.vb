@@ -39,7 +39,7 @@ Public Class FrmSubLedgerParties
                 OrElse Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarSubLedgerParties", True) Then
                 Throw New UnauthorizedAccessException("ليس لديك ترخيص أو صلاحية شاشة الحسابات التحليلية.")
             End If
-            If Not VelratoSubLedgerSettings.IsEnabled() Then
+            If Not SilaSubLedgerSettings.IsEnabled() Then
                 Throw New InvalidOperationException("الأستاذ المساعد غير مفعّل لهذه الشركة. فعّله من «إعداد الأستاذ المساعد».")
             End If
 
@@ -50,11 +50,11 @@ Public Class FrmSubLedgerParties
             CType(GroupByPartyEditor.Parent, TableLayoutPanel).ColumnStyles(5).Width = If(GroupByPartyEditor.Visible, 120, 0)
 
             ' وضع دليل الحسابات من إعداد الشركة.
-            _chartMode = VelratoSubLedgerControlService.ChartMode()
+            _chartMode = SilaSubLedgerControlService.ChartMode()
             ' Only control accounts whose party type the user may pick are kept. An empty result
             ' closes the screen.
-            _controls = VelratoSubLedgerControlService.LoadControls(ConnectionString).
-                Where(Function(c) VelratoSubLedgerPickPolicy.CanPickType(VelratoSubLedgerControlService.PartyTypePermission(c.PartyType))).ToList()
+            _controls = SilaSubLedgerControlService.LoadControls(ConnectionString).
+                Where(Function(c) VelratoSubLedgerPickPolicy.CanPickType(SilaSubLedgerControlService.PartyTypePermission(c.PartyType))).ToList()
             If _controls.Count = 0 Then
                 Throw New UnauthorizedAccessException("لا توجد حسابات إجمالية مسموح لك بنوع حساباتها التحليلية.")
             End If
@@ -65,7 +65,7 @@ Public Class FrmSubLedgerParties
             _loading = True
             TypeEditor.Properties.Items.Clear()
             TypeEditor.Properties.Items.Add("الكل")
-            TypeEditor.Properties.Items.AddRange(VelratoSubLedgerControlService.PresentTypeCaptions(_controls))
+            TypeEditor.Properties.Items.AddRange(SilaSubLedgerControlService.PresentTypeCaptions(_controls))
             TypeEditor.SelectedIndex = 0
             BindControlEditor()
             ' A preset control account is applied only if it is in the permitted list; otherwise
@@ -100,7 +100,7 @@ Public Class FrmSubLedgerParties
     Private Function TypeControls() As List(Of SilaSubLedgerControl)
         ' Index 0 is the "all" item; -1 (no selection) is treated the same.
         If TypeEditor.SelectedIndex <= 0 Then Return _controls
-        Dim selectedType = VelratoSubLedgerControlService.PartyTypeFromCaption(Convert.ToString(TypeEditor.EditValue, CultureInfo.InvariantCulture))
+        Dim selectedType = SilaSubLedgerControlService.PartyTypeFromCaption(Convert.ToString(TypeEditor.EditValue, CultureInfo.InvariantCulture))
         Return _controls.Where(Function(c) c.PartyType = selectedType).ToList()
     End Function
 
@@ -149,7 +149,7 @@ Public Class FrmSubLedgerParties
                     "FROM dbo.ViewTree v JOIN dbo.TblTree t ON t.TreeID=v.TreeID " &
                     "OUTER APPLY (SELECT MAX(n.DocumentDate) AS LastMove FROM dbo.TblQaid q JOIN dbo.TblQaidNo n ON n.QaidID=q.QaidID " &
                     "WHERE q.TreeID=t.TreeID AND q.Del<>1 AND q.DocumentWait<>1) m " &
-                    "WHERE " & VelratoSubLedgerControlService.PartyScopePredicate(control, _chartMode, "v", "t") & " AND ISNULL(t.Del,0)<>1" & showHideTreeSql & treeCostSql
+                    "WHERE " & SilaSubLedgerControlService.PartyScopePredicate(control, _chartMode, "v", "t") & " AND ISNULL(t.Del,0)<>1" & showHideTreeSql & treeCostSql
                 ' The zero test uses the same stored balance shown in the grid.
                 If Not ShowZeroEditor.Checked Then sql &= " AND ISNULL(t.TreeMelsavel,0)<>0"
                 sql &= " ORDER BY t.TreeNum"
@@ -255,16 +255,16 @@ Public Class FrmSubLedgerParties
                 End If
             End If
 
-            Dim newCardPermission = VelratoSubLedgerControlService.PartyTypePermission(control.PartyType)
+            Dim newCardPermission = SilaSubLedgerControlService.PartyTypePermission(control.PartyType)
             Dim newTreeID As Long
-            Using frm = VelratoAccountScreens.CreateCard(newCardPermission)
+            Using frm = SilaAccountScreens.CreateCard(newCardPermission)
                 frm.TempParentTreeID = control.TreeID
                 frm.EntryLicensePermission = newCardPermission
                 frm.Name = "بطاقة حساب تحليلي"
                 frm.Text = "بطاقة حساب تحليلي — " & control.TreeName
                 ' Returns the new account's ID. The grid reloads even when no account was created,
                 ' and the message shows only for an ID above 0.
-                newTreeID = VelratoAccountScreens.ShowForCreation(frm, Me)
+                newTreeID = SilaAccountScreens.ShowForCreation(frm, Me)
             End Using
             ReloadParties(newTreeID)
             If newTreeID > 0 Then StatusLabel.Text = "أُضيف الحساب التحليلي تحت «" & control.TreeName & "»."
@@ -280,8 +280,8 @@ Public Class FrmSubLedgerParties
             Dim treeID = Convert.ToInt64(row("TreeID"), CultureInfo.InvariantCulture)
             ' Rows only come from _controls, so the match exists.
             Dim control = _controls.First(Function(c) c.TreeID = Convert.ToInt64(row("ControlID"), CultureInfo.InvariantCulture))
-            Dim permission = VelratoSubLedgerControlService.PartyTypePermission(control.PartyType)
-            Using form = VelratoAccountScreens.CreateCard(permission)
+            Dim permission = SilaSubLedgerControlService.PartyTypePermission(control.PartyType)
+            Using form = SilaAccountScreens.CreateCard(permission)
                 form.TempParentTreeID = control.TreeID
                 form.EntryLicensePermission = permission
                 form.Name = "بطاقة حساب تحليلي"

@@ -56,12 +56,12 @@ Public Class FrmSubLedgerSetup
         ' Unsaved changes are never reported while loading or after a failed read.
         SaveStatus.ExternalUnsavedChanges = Function() _saveStatusLoaded AndAlso Not _loading AndAlso Not _saveStatusReadFailed AndAlso Not String.Equals(_saveStatusBaseline, CaptureSetupStatusSignature(), StringComparison.Ordinal)
         PartyTypeRepository.Items.Clear()
-        PartyTypeRepository.Items.AddRange(VelratoSubLedgerControlService.PartyTypeCaptions())
+        PartyTypeRepository.Items.AddRange(SilaSubLedgerControlService.PartyTypeCaptions())
         CompanyModeEditor.Properties.Items.Clear()
         CompanyModeEditor.Properties.Items.AddRange(New Object() {
-            VelratoSubLedgerSettings.ModeCaption(0),
-            VelratoSubLedgerSettings.ModeCaption(1),
-            VelratoSubLedgerSettings.ModeCaption(2)})
+            SilaSubLedgerSettings.ModeCaption(0),
+            SilaSubLedgerSettings.ModeCaption(1),
+            SilaSubLedgerSettings.ModeCaption(2)})
     End Sub
 
     Private ReadOnly Property ConnectionString As String
@@ -78,12 +78,12 @@ Public Class FrmSubLedgerSetup
             End If
             ' Without the schema nothing is loaded, so _saveStatusLoaded stays False and saving
             ' stays refused.
-            If Not VelratoSubLedgerSettings.SchemaReady(ConnectionString) Then
+            If Not SilaSubLedgerSettings.SchemaReady(ConnectionString) Then
                 SetEditable(False)
                 StatusLabel.Text = "يلزم تطبيق تحديث قاعدة الشركة لإتاحة الأستاذ المساعد. أعد الدخول بعد التحديث."
                 Return
             End If
-            _chartMode = VelratoSubLedgerControlService.ChartMode()
+            _chartMode = SilaSubLedgerControlService.ChartMode()
             If _chartMode = 0 Then
                 StatusLabel.Text = "الشركة بدون دليل حسابات؛ الأستاذ المساعد يعمل مع الدليل المالي أو التجاري."
             End If
@@ -109,21 +109,21 @@ Public Class FrmSubLedgerSetup
         _saveStatusReadFailed = True
         Using SaveStatus.BeginLoading()
             Try
-                Dim settings = VelratoSubLedgerSettings.Load(ConnectionString)
+                Dim settings = SilaSubLedgerSettings.Load(ConnectionString)
                 UseSubLedgerToggle.IsOn = settings.Enabled
                 ' Set while _loading is True, so ModeChanged neither rewrites the hint nor queues
                 ' a status refresh.
                 CompanyModeEditor.SelectedIndex = settings.PickMode
 
                 _controls = NewControlsTable()
-                For Each c In VelratoSubLedgerControlService.LoadControls(ConnectionString)
+                For Each c In SilaSubLedgerControlService.LoadControls(ConnectionString)
                     ' PartyCount and Status are placeholders that RecheckAll fills in.
-                    _controls.Rows.Add(c.TreeID, c.TreeNum, c.TreeName, c.TreeLevel, VelratoSubLedgerControlService.PartyTypeCaption(c.PartyType), 0, "", c.Note)
+                    _controls.Rows.Add(c.TreeID, c.TreeNum, c.TreeName, c.TreeLevel, SilaSubLedgerControlService.PartyTypeCaption(c.PartyType), 0, "", c.Note)
                 Next
                 ControlsGrid.DataSource = _controls
                 RecheckAll()
 
-                _groups = VelratoSubLedgerSettings.LoadGroupModes(ConnectionString)
+                _groups = SilaSubLedgerSettings.LoadGroupModes(ConnectionString)
                 ' The caption column is filled here, and AcceptChanges then clears the Modified
                 ' state that filling caused. SaveAll writes only group rows still marked Modified,
                 ' so without this every group would be saved on each save.
@@ -156,7 +156,7 @@ Public Class FrmSubLedgerSetup
     Private Function UnregisteredParentsLine() As String
         Try
             Dim registered = ControlIds()
-            Dim count = VelratoSubLedgerControlService.HarvestCandidates(ConnectionString).
+            Dim count = SilaSubLedgerControlService.HarvestCandidates(ConnectionString).
                 Count(Function(c) Not registered.Contains(c.TreeID))
             Return If(count = 0, "", " دفاتر المستندات تشير إلى " & count & " حساب غير مسجل حسابًا إجماليًا؛ اضغط «اقتراح الحسابات» وراجعها.")
         Catch
@@ -189,7 +189,7 @@ Public Class FrmSubLedgerSetup
     ''' A negative mode means the group follows the company mode.
     ''' </summary>
     Private Shared Function GroupModeCaption(mode As Integer) As String
-        Return If(mode < 0, "يتبع الشركة", VelratoSubLedgerSettings.ModeCaption(mode))
+        Return If(mode < 0, "يتبع الشركة", SilaSubLedgerSettings.ModeCaption(mode))
     End Function
 
     ''' <summary>
@@ -200,7 +200,7 @@ Public Class FrmSubLedgerSetup
         Select Case (If(caption, "")).Trim
             Case "حر" : Return 0
             Case "تحليلي فقط" : Return 1
-            Case VelratoSubLedgerSettings.ModeCaption(2), "الأستاذ أولًا" : Return 2
+            Case SilaSubLedgerSettings.ModeCaption(2), "الأستاذ أولًا" : Return 2
             Case Else : Return -1
         End Select
     End Function
@@ -226,8 +226,8 @@ Public Class FrmSubLedgerSetup
     ''' يصلح: … | تنبيه: …". With neither, it reads "سليم".
     ''' </summary>
     Private Sub RecheckRow(row As DataRow, ids As IEnumerable(Of Long))
-        Dim partyType = VelratoSubLedgerControlService.PartyTypeFromCaption(Convert.ToString(row("PartyTypeCaption"), CultureInfo.InvariantCulture))
-        Dim validation = VelratoSubLedgerControlService.Validate(ConnectionString,
+        Dim partyType = SilaSubLedgerControlService.PartyTypeFromCaption(Convert.ToString(row("PartyTypeCaption"), CultureInfo.InvariantCulture))
+        Dim validation = SilaSubLedgerControlService.Validate(ConnectionString,
             Convert.ToInt64(row("TreeID"), CultureInfo.InvariantCulture), partyType, ids, _chartMode)
         row("TreeNum") = validation.TreeNum
         row("TreeName") = validation.TreeName
@@ -247,7 +247,7 @@ Public Class FrmSubLedgerSetup
         If treeID <= 0 OrElse ControlIds().Contains(treeID) Then Return
         Dim row = _controls.NewRow()
         row("TreeID") = treeID
-        row("PartyTypeCaption") = If(VelratoSubLedgerControlService.NormalizePartyType(partyType) = "", "", VelratoSubLedgerControlService.PartyTypeCaption(partyType))
+        row("PartyTypeCaption") = If(SilaSubLedgerControlService.NormalizePartyType(partyType) = "", "", SilaSubLedgerControlService.PartyTypeCaption(partyType))
         row("PartyCount") = 0
         row("Note") = ""
         _controls.Rows.Add(row)
@@ -259,7 +259,7 @@ Public Class FrmSubLedgerSetup
             ' The count is taken as a difference because duplicates are skipped. Running this
             ' twice adds 0 the second time.
             Dim before = ControlIds().Count
-            For Each c In VelratoSubLedgerControlService.HarvestCandidates(ConnectionString)
+            For Each c In SilaSubLedgerControlService.HarvestCandidates(ConnectionString)
                 AddCandidate(c.TreeID, c.PartyType)
             Next
             RecheckAll()
@@ -300,20 +300,20 @@ Public Class FrmSubLedgerSetup
             ' Map each current caption to its party type before the wizard
             ' renames anything, then refresh the captions of the existing rows.
             Dim oldCaptionByCode As New Dictionary(Of String, String)(StringComparer.Ordinal)
-            For Each code In VelratoSubLedgerControlService.PartyTypes
-                oldCaptionByCode(VelratoSubLedgerControlService.PartyTypeCaption(code)) = code
+            For Each code In SilaSubLedgerControlService.PartyTypes
+                oldCaptionByCode(SilaSubLedgerControlService.PartyTypeCaption(code)) = code
             Next
             Using f As New FrmSubLedgerTypeNew() With {.ConnectionString = ConnectionString}
                 If f.ShowDialog(Me) <> DialogResult.OK OrElse Not f.TypesChanged Then Return
                 _loading = True
                 Try
                     PartyTypeRepository.Items.Clear()
-                    PartyTypeRepository.Items.AddRange(VelratoSubLedgerControlService.PartyTypeCaptions())
+                    PartyTypeRepository.Items.AddRange(SilaSubLedgerControlService.PartyTypeCaptions())
                     For Each row As DataRow In _controls.Rows
                         If row.RowState = DataRowState.Deleted Then Continue For
                         Dim code As String = Nothing
                         If oldCaptionByCode.TryGetValue(Convert.ToString(row("PartyTypeCaption"), CultureInfo.InvariantCulture), code) Then
-                            row("PartyTypeCaption") = VelratoSubLedgerControlService.PartyTypeCaption(code)
+                            row("PartyTypeCaption") = SilaSubLedgerControlService.PartyTypeCaption(code)
                         End If
                     Next
                 Finally
@@ -350,7 +350,7 @@ Public Class FrmSubLedgerSetup
 
     Private Sub ModeChanged(sender As Object, e As EventArgs) Handles CompanyModeEditor.SelectedIndexChanged
         If _loading Then Return
-        ModeHintLabel.Text = VelratoSubLedgerSettings.ModeCaption(CompanyModeEditor.SelectedIndex) & ": " & VelratoSubLedgerSettings.ModeDescription(CompanyModeEditor.SelectedIndex) & " في القيد يبقى الحساب الإجمالي اختياريًا، ونمط مجموعة الصلاحيات يضيّق ولا يوسّع."
+        ModeHintLabel.Text = SilaSubLedgerSettings.ModeCaption(CompanyModeEditor.SelectedIndex) & ": " & SilaSubLedgerSettings.ModeDescription(CompanyModeEditor.SelectedIndex) & " في القيد يبقى الحساب الإجمالي اختياريًا، ونمط مجموعة الصلاحيات يضيّق ولا يوسّع."
         If SaveStatus IsNot Nothing Then SaveStatus.QueueRefresh()
     End Sub
 
@@ -375,7 +375,7 @@ Public Class FrmSubLedgerSetup
             Dim payload As New List(Of SilaSubLedgerControl)
             For Each row As DataRow In _controls.Rows
                 If row.RowState = DataRowState.Deleted Then Continue For
-                Dim partyType = VelratoSubLedgerControlService.PartyTypeFromCaption(Convert.ToString(row("PartyTypeCaption"), CultureInfo.InvariantCulture))
+                Dim partyType = SilaSubLedgerControlService.PartyTypeFromCaption(Convert.ToString(row("PartyTypeCaption"), CultureInfo.InvariantCulture))
                 payload.Add(New SilaSubLedgerControl() With {
                     .TreeID = Convert.ToInt64(row("TreeID"), CultureInfo.InvariantCulture),
                     .PartyType = partyType,
@@ -391,19 +391,19 @@ Public Class FrmSubLedgerSetup
             committed = True
             _saveStatusSaving = True
             SaveStatus.RefreshStatus()
-            VelratoSubLedgerControlService.SaveControls(ConnectionString, payload, userID, _chartMode)
+            SilaSubLedgerControlService.SaveControls(ConnectionString, payload, userID, _chartMode)
             ' A combo with nothing selected (-1) is stored as mode 0.
-            VelratoSubLedgerSettings.Save(ConnectionString, UseSubLedgerToggle.IsOn, Math.Max(0, CompanyModeEditor.SelectedIndex))
+            SilaSubLedgerSettings.Save(ConnectionString, UseSubLedgerToggle.IsOn, Math.Max(0, CompanyModeEditor.SelectedIndex))
             ' The cache is cleared after the settings are written so later reads use the new
             ' values.
-            VelratoSubLedgerDisplay.ResetCache()
+            SilaSubLedgerDisplay.ResetCache()
             Dim groupModes As New Dictionary(Of Long, Integer)()
             For Each grow As DataRow In _groups.Rows
                 ' Only rows the user edited since the last load are written. An unrecognized
                 ' caption is saved as -1, meaning follow the company.
                 If grow.RowState = DataRowState.Modified Then groupModes(Convert.ToInt64(grow("GroupNo"), CultureInfo.InvariantCulture)) = GroupModeValue(Convert.ToString(grow("PickModeCaption"), CultureInfo.InvariantCulture))
             Next
-            If groupModes.Count > 0 Then VelratoSubLedgerSettings.SaveGroupModes(ConnectionString, groupModes)
+            If groupModes.Count > 0 Then SilaSubLedgerSettings.SaveGroupModes(ConnectionString, groupModes)
 
             ' Set before ReloadAll and the main window refresh, so a failure in those steps does
             ' not mark a stored save as unknown.
@@ -412,7 +412,7 @@ Public Class FrmSubLedgerSetup
             SaveStatus.ReportSaved(operationToken, "تم حفظ إعداد الأستاذ المساعد")
             SetUserHistory(0, 0, "إعداد الأستاذ المساعد", "الحسابات الإجمالية: " & payload.Count & _
                 " | التفعيل: " & If(UseSubLedgerToggle.IsOn, "نعم", "لا") & _
-                " | نمط الشركة: " & VelratoSubLedgerSettings.ModeCaption(CompanyModeEditor.SelectedIndex) & _
+                " | نمط الشركة: " & SilaSubLedgerSettings.ModeCaption(CompanyModeEditor.SelectedIndex) & _
                 " | مجموعات معدلة: " & groupModes.Count)
             ' Reloading from the database resets the row states and the baseline to what was
             ' stored.

@@ -41,7 +41,7 @@ Public Class FrmSubLedgerTypeNew
             ' ApplySelectedType runs once below, after Finally clears the flag.
             _loadingTypes = True
             _customTypes.Clear()
-            _customTypes.AddRange(VelratoSubLedgerControlService.LoadCustomTypes(ConnectionString))
+            _customTypes.AddRange(SilaSubLedgerControlService.LoadCustomTypes(ConnectionString))
             TypeEditor.Properties.Items.Clear()
             TypeEditor.Properties.Items.Add("نوع جديد")
             For Each customType As SilaSubLedgerTypeInfo In _customTypes
@@ -120,10 +120,10 @@ Public Class FrmSubLedgerTypeNew
             Dim row As SilaSubLedgerTypeInfo
             If selected Is Nothing Then
                 ' Item 1 is credit, and any other index is saved as debit.
-                row = VelratoSubLedgerControlService.AddCustomType(ConnectionString, NameEditor.Text,
+                row = SilaSubLedgerControlService.AddCustomType(ConnectionString, NameEditor.Text,
                     NatureEditor.SelectedIndex <> 1, classCode, CLng(OBJ.ToDec(User, Nothing)))
             Else
-                row = VelratoSubLedgerControlService.UpdateCustomType(ConnectionString, selected.Code, NameEditor.Text,
+                row = SilaSubLedgerControlService.UpdateCustomType(ConnectionString, selected.Code, NameEditor.Text,
                     CLng(OBJ.ToDec(User, Nothing)))
             End If
             SaveStatus.ReportSaved(operation, "تم الحفظ")
@@ -159,7 +159,7 @@ Public Class FrmSubLedgerTypeNew
                 Me, "إخفاء النوع «" & selected.Caption & "» من القائمة؟", Text,
                 MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then Return
 
-            VelratoSubLedgerControlService.HideCustomType(ConnectionString, selected.Code, CLng(OBJ.ToDec(User, Nothing)))
+            SilaSubLedgerControlService.HideCustomType(ConnectionString, selected.Code, CLng(OBJ.ToDec(User, Nothing)))
             TypesChanged = True
             ' Hiding returns no type, so the caller must not expect CreatedType.
             CreatedType = Nothing

@@ -24,9 +24,9 @@ Partial Public Class FrmSupplierPerformance
             ' The default period runs from 1 January of the current year to today.
             DateFrom.EditValue = New Date(Date.Today.Year, 1, 1)
             DateTo.EditValue = Date.Today
-            VelratoDimensionUi.ApplyBranchLayoutFilter(BranchID, BranchName, ReportLayoutBranchName)
-            VelratoDimensionUi.ResetReportBranch(BranchID, BranchName)
-            Grid.DataSource = VelratoSupplierPerformanceService.EmptyResult()
+            SilaDimensionUi.ApplyBranchLayoutFilter(BranchID, BranchName, ReportLayoutBranchName)
+            SilaDimensionUi.ResetReportBranch(BranchID, BranchName)
+            Grid.DataSource = SilaSupplierPerformanceService.EmptyResult()
             colLastPrices.Visible = False
         Catch ex As Exception
             FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر فتح «أداء الموردين».",
@@ -109,7 +109,7 @@ Partial Public Class FrmSupplierPerformance
         End If
         Dim ana As New FrmPurchaseAnalysis With {
             .ConnectionString = ConnectionString,
-            .InitialSupplierID = VelratoOrderWorkflowSql.ToLong(View.GetRowCellValue(View.FocusedRowHandle, "TreeID")),
+            .InitialSupplierID = SilaOrderWorkflowSql.ToLong(View.GetRowCellValue(View.FocusedRowHandle, "TreeID")),
             .InitialSupplierName = Convert.ToString(View.GetRowCellValue(View.FocusedRowHandle, "SupplierName"), System.Globalization.CultureInfo.InvariantCulture),
             .InitialDimension = VelratoPurchaseAnalysisDimension.Item,
             .InitialPeriodFrom = PeriodFrom(),
@@ -145,7 +145,7 @@ Partial Public Class FrmSupplierPerformance
             link.Component = Grid
             link.RightToLeftLayout = True
             ps.ExportOptions.PrintPreview.DefaultFileName = "أداء الموردين"
-            VelratoGridPrint.PrepareRightToLeft(link)
+            SilaGridPrint.PrepareRightToLeft(link)
             VelratoReportFrame.Apply(link, BuildPrintFrame())
             ' The document must be built before the viewer is given the link.
             link.CreateDocument()
@@ -178,7 +178,7 @@ Partial Public Class FrmSupplierPerformance
         frame.AddFiltersExcept(If(_shell.AppliedFilterTitle, _shell.CaptureFilters()),
                                {"من تاريخ", "إلى تاريخ", "صنف للأسعار"})
         frame.AddFilter("أسعار الصنف", ItemName.Text)
-        frame.AddFilter("الفرع", VelratoDimensionUi.BranchTitleSuffix(BranchID, BranchName, "").Trim())
+        frame.AddFilter("الفرع", SilaDimensionUi.BranchTitleSuffix(BranchID, BranchName, "").Trim())
         frame.AddGridFilter(Grid)
         Return frame
     End Function
@@ -213,12 +213,12 @@ Partial Public Class FrmSupplierPerformance
         End If
 
         EnsureReportShell()
-        Dim filter As New VelratoSupplierPerformanceFilter With {
+        Dim filter As New SilaSupplierPerformanceFilter With {
             .FromDate = PeriodFrom(),
             .ToDate = PeriodTo(),
-            .SupplierTreeID = VelratoDimensionTags.ToId(SupplierID.Text),
-            .ItemID = VelratoDimensionTags.ToId(ItemID.Text),
-            .BranchID = VelratoDimensionTags.ToId(BranchID.Text),
+            .SupplierTreeID = SilaDimensionTags.ToId(SupplierID.Text),
+            .ItemID = SilaDimensionTags.ToId(ItemID.Text),
+            .BranchID = SilaDimensionTags.ToId(BranchID.Text),
             .UserNo = CLng(OBJ.ToDec(User)),
             .SheetCondition = VelratoBranchScope.SheetCondition("BranchID")
         }
@@ -235,7 +235,7 @@ Partial Public Class FrmSupplierPerformance
         Dim sw = System.Diagnostics.Stopwatch.StartNew()
         Try
             Dim dt = Await System.Threading.Tasks.Task.Run(
-                Function() VelratoSupplierPerformanceService.Fetch(filter, conn))
+                Function() SilaSupplierPerformanceService.Fetch(filter, conn))
             ' Drop this result if the form closed during the fetch or a later search bumped
             ' _version. Binding stale rows would overwrite the newer grid.
             If Me.IsDisposed OrElse version <> _version Then Exit Sub
@@ -243,7 +243,7 @@ Partial Public Class FrmSupplierPerformance
             ' Read the focused row's TreeID before rebinding, since replacing DataSource
             ' invalidates row handles. Zero means nothing was focused, so focus is not restored.
             Dim keepItemId As Long = If(View.FocusedRowHandle >= 0,
-                VelratoOrderWorkflowSql.ToLong(View.GetRowCellValue(View.FocusedRowHandle, "TreeID")), 0)
+                SilaOrderWorkflowSql.ToLong(View.GetRowCellValue(View.FocusedRowHandle, "TreeID")), 0)
             Grid.DataSource = dt
             ' The last-prices column appears only when an item filter is set. VisibleIndex = count
             ' places it after all visible columns.
@@ -264,7 +264,7 @@ Partial Public Class FrmSupplierPerformance
             For Each r As System.Data.DataRow In dt.Rows
                 ' Any value below 100 means the supplier was late at least once. Null percentages
                 ' are not counted.
-                If Not IsDBNull(r("OnTimePercent")) AndAlso VelratoOrderWorkflowSql.ToDec(r("OnTimePercent")) < 100D Then lowOnTime += 1
+                If Not IsDBNull(r("OnTimePercent")) AndAlso SilaOrderWorkflowSql.ToDec(r("OnTimePercent")) < 100D Then lowOnTime += 1
                 If Not IsDBNull(r("InsufficientData")) AndAlso CBool(r("InsufficientData")) Then insufficient += 1
             Next
             StatusLabel.Text = If(dt.Rows.Count = 0,

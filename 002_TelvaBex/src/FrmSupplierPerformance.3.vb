@@ -35,8 +35,8 @@ Partial Public Class FrmSupplierPerformance
         End Using
     End Function
     Private Async Sub ItemButton(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles ItemName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ItemID.Text = ""
             ItemName.Text = ""
             Return
@@ -46,7 +46,7 @@ Partial Public Class FrmSupplierPerformance
     Private Async Sub ItemClick(sender As Object, e As EventArgs) Handles ItemName.Click
         ' A press on the delete button also raises Click. The mark set in ItemButton is consumed
         ' here, so clearing the item does not open the item search.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
         Await PickItemAsync()
     End Sub
     Private Async Function PickItemAsync() As Task
@@ -61,6 +61,6 @@ Partial Public Class FrmSupplierPerformance
         If selectedItemID <= 0 Then Return
         ItemID.Text = selectedItemID.ToString(Globalization.CultureInfo.InvariantCulture)
         Dim connectionString As String = Cs()
-        ItemName.Text = Await Task.Run(Function() SilaSupplierPriceListService.ItemName(connectionString, selectedItemID))
+        ItemName.Text = Await Task.Run(Function() VelratoSupplierPriceListService.ItemName(connectionString, selectedItemID))
     End Function
 End Class

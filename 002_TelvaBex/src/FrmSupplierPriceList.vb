@@ -50,9 +50,9 @@ Public Class FrmSupplierPriceList
     ''' </summary>
     Private Function CurrentEntry() As SilaSupplierPriceEntry
         Return New SilaSupplierPriceEntry With {
-                    .ID = VelratoDimensionTags.ToId(AgreementID.Text),
-                    .SupplierTreeID = VelratoDimensionTags.ToId(SupplierID.Text),
-                    .ItemID = VelratoDimensionTags.ToId(ItemID.Text),
+                    .ID = SilaDimensionTags.ToId(AgreementID.Text),
+                    .SupplierTreeID = SilaDimensionTags.ToId(SupplierID.Text),
+                    .ItemID = SilaDimensionTags.ToId(ItemID.Text),
                     .UnitID = If(UnitEditor.EditValue Is Nothing OrElse IsDBNull(UnitEditor.EditValue), 0L, CLng(OBJ.ToDec(UnitEditor.EditValue, Nothing))),
                     .Price = CDec(OBJ.ToDec(PriceEditor.EditValue, Nothing)),
                     .CurrID = If(CurrencyEditor.EditValue Is Nothing OrElse IsDBNull(CurrencyEditor.EditValue), 0L, CLng(OBJ.ToDec(CurrencyEditor.EditValue, Nothing))),
@@ -83,8 +83,8 @@ Public Class FrmSupplierPriceList
             StatusLabel.Text = "لا اتفاقيات للطباعة."
             Return
         End If
-        VelratoGridPrint.ShowPreview(Grid, New VelratoReportFrameInfo With {
-            .Title = VelratoGridPrint.TitleFromCaption(Text),
+        SilaGridPrint.ShowPreview(Grid, New VelratoReportFrameInfo With {
+            .Title = SilaGridPrint.TitleFromCaption(Text),
             .PrintedBy = Convert.ToString(TelvaBexModule.UserCaption),
             .PrintedAt = Now})
     End Sub
@@ -163,7 +163,7 @@ Public Class FrmSupplierPriceList
         Dim agreementsActiveToday As Integer = 0
         For Each sourceRow As DataRow In table.Rows
             ' Only State 0 counts as active today.
-            If VelratoOrderWorkflowSql.ToInt(sourceRow("State")) = 0 Then agreementsActiveToday += 1
+            If SilaOrderWorkflowSql.ToInt(sourceRow("State")) = 0 Then agreementsActiveToday += 1
         Next
         ' For example, 12 rows with 9 at State 0 give "الاتفاقيات: 12 | السارية اليوم: 9". The
         ' invariant culture keeps the digits fixed.
@@ -182,17 +182,17 @@ Public Class FrmSupplierPriceList
         SupplierName.Text = Convert.ToString(rowSource("SupplierName"), CultureInfo.InvariantCulture)
         ItemID.Text = Convert.ToString(rowSource("ItemID"), CultureInfo.InvariantCulture)
         ItemName.Text = Convert.ToString(rowSource("ItemName"), CultureInfo.InvariantCulture)
-        PriceEditor.EditValue = VelratoOrderWorkflowSql.ToDec(rowSource("Price"))
+        PriceEditor.EditValue = SilaOrderWorkflowSql.ToDec(rowSource("Price"))
         ' CurrID 0 or less is shown as empty, the same as the base currency in CurrentEntry.
-        CurrencyEditor.EditValue = If(VelratoOrderWorkflowSql.ToLong(rowSource("CurrID")) > 0L, CObj(VelratoOrderWorkflowSql.ToLong(rowSource("CurrID"))), Nothing)
-        MinQtyEditor.EditValue = VelratoOrderWorkflowSql.ToDec(rowSource("MinQty"))
+        CurrencyEditor.EditValue = If(SilaOrderWorkflowSql.ToLong(rowSource("CurrID")) > 0L, CObj(SilaOrderWorkflowSql.ToLong(rowSource("CurrID"))), Nothing)
+        MinQtyEditor.EditValue = SilaOrderWorkflowSql.ToDec(rowSource("MinQty"))
         ' .Date drops any time part, to match the yyyy-MM-dd editors.
         FromDate.EditValue = If(IsDBNull(rowSource("FromDate")), Nothing, CObj(Convert.ToDateTime(rowSource("FromDate"), CultureInfo.InvariantCulture).Date))
         ToDate.EditValue = If(IsDBNull(rowSource("ToDate")), Nothing, CObj(Convert.ToDateTime(rowSource("ToDate"), CultureInfo.InvariantCulture).Date))
         NoteEditor.Text = Convert.ToString(rowSource("Note"), CultureInfo.InvariantCulture)
         ' Units are loaded last because they are fetched per item. LoadUnitsAsync then discards
         ' them if another row was picked meanwhile.
-        Await LoadUnitsAsync(VelratoOrderWorkflowSql.ToLong(rowSource("ItemID")), VelratoOrderWorkflowSql.ToLong(rowSource("UnitID")))
+        Await LoadUnitsAsync(SilaOrderWorkflowSql.ToLong(rowSource("ItemID")), SilaOrderWorkflowSql.ToLong(rowSource("UnitID")))
     End Sub
 
     Private Async Function LoadUnitsAsync(ByVal forItem As Long, ByVal selectedUnit As Long) As Task
@@ -206,7 +206,7 @@ Public Class FrmSupplierPriceList
         If IsDisposed Then Return
         ' The item may have changed while the units were loading. Dropping a result for an older
         ' item keeps the unit list from belonging to a different item.
-        If VelratoDimensionTags.ToId(ItemID.Text) <> forItem Then Return
+        If SilaDimensionTags.ToId(ItemID.Text) <> forItem Then Return
         UnitEditor.Properties.DataSource = units
         UnitEditor.EditValue = If(selectedUnit > 0L, CObj(selectedUnit), Nothing)
     End Function
@@ -251,7 +251,7 @@ Public Class FrmSupplierPriceList
     Private Async Sub DeleteClick(sender As Object, e As EventArgs) Handles BtnDelete.Click
         ' Same re-entry guard as for save.
         If _busy Then Return
-        Dim agreementId As Long = VelratoDimensionTags.ToId(Me.AgreementID.Text)
+        Dim agreementId As Long = SilaDimensionTags.ToId(Me.AgreementID.Text)
         If agreementId <= 0 Then
             StatusLabel.Text = "اختر اتفاقية من السجل أولًا."
             Return
@@ -302,7 +302,7 @@ Public Class FrmSupplierPriceList
             suppliers = Await Task.Run(Function()
                 Using connection As New SqlConnection(schemaConnection)
                     connection.Open()
-                    Return VelratoRfqService.SupplierCandidates(connection, Nothing)
+                    Return SilaRfqService.SupplierCandidates(connection, Nothing)
                 End Using
             End Function)
         Catch ex As Exception

@@ -376,7 +376,7 @@ Partial Public Class FrmSystemAlertsCenter
                 e.Appearance.ForeColor = Color.DarkGreen
         End Select
         ' The theme helper runs for every data row, including rows left uncolored.
-        SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+        VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
     End Sub
 
     Private Sub SummaryGrid_RowStyle(ByVal sender As Object, ByVal e As RowStyleEventArgs) Handles GridViewSummary.RowStyle
@@ -387,7 +387,7 @@ Partial Public Class FrmSystemAlertsCenter
             Case 2 : e.Appearance.BackColor = Color.LemonChiffon
             Case 1 : e.Appearance.BackColor = Color.Honeydew
         End Select
-        SilaWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
+        VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
     End Sub
 
     Private Sub GridViewSummary_DoubleClick(ByVal sender As Object, ByVal e As EventArgs) Handles GridViewSummary.DoubleClick

@@ -218,7 +218,7 @@ Partial Public Class FrmSystemAlertsCenter
                     ' ActionKey must parse as a Guid; anything else opens nothing.
                     If Not Guid.TryParse(SafeString(row, "ActionKey", ""), requestKey) Then Exit Sub
                     Dim syncFrm As New FrmSilaSyncCenter With {.PreselectRequestID = requestKey}
-                    SilaFormPlacement.CenterOnOwner(syncFrm, Me, False)
+                    VelratoFormPlacement.CenterOnOwner(syncFrm, Me, False)
                     syncFrm.Show(Me)
 
                 Case "shiftanalysis"
@@ -292,7 +292,7 @@ Partial Public Class FrmSystemAlertsCenter
         ' Right-to-left layout is set after PrepareRightToLeft and before the frame is applied, so
         ' the header and footer follow the same direction.
         l.RightToLeftLayout = True
-        SilaReportFrame.Apply(l, BuildPrintFrame(company))
+        VelratoReportFrame.Apply(l, BuildPrintFrame(company))
         ps.ExportOptions.PrintPreview.DefaultFileName = Me.Text
         Return l
     End Function

@@ -5,7 +5,7 @@ Partial Public Class FrmTarkeba
     Inherits DevExpress.XtraEditors.XtraForm
 
     Private Sub EnsureItemPickerEditors()
-        SilaItemPickerEditorSupport.Attach(
+        VelratoItemPickerEditorSupport.Attach(
             MontajName,
             Sub() If BtnSearch.Enabled Then btn_Search_Click(BtnSearch, EventArgs.Empty),
             AddressOf ClearRecipeItemPicker)
@@ -54,7 +54,7 @@ Partial Public Class FrmTarkeba
     End Sub
 
     Private Sub EditTemplateExpenseLines(sender As Object, e As EventArgs)
-        If Not FrmItem.IsItemChildMutationAllowed(SilaWorkspaceAuthorizationService.CurrentUserNumber(), UserDr, False) Then
+        If Not FrmItem.IsItemChildMutationAllowed(VelratoWorkspaceAuthorizationService.CurrentUserNumber(), UserDr, False) Then
             XtraMessageBox.Show(Me, "ليس لديك صلاحية تنفيذ العملية.", "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return
         End If
@@ -240,7 +240,7 @@ Partial Public Class FrmTarkeba
 
     Private Sub BtnSave_Click(sender As Object, e As EventArgs) Handles BtnSave.Click
 
-        If Not FrmItem.IsItemChildMutationAllowed(SilaWorkspaceAuthorizationService.CurrentUserNumber(), UserDr, False) Then
+        If Not FrmItem.IsItemChildMutationAllowed(VelratoWorkspaceAuthorizationService.CurrentUserNumber(), UserDr, False) Then
             XtraMessageBox.Show("ليس لديك صلاحية تنفيذ العملية.", "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
         End If
@@ -316,7 +316,7 @@ Partial Public Class FrmTarkeba
     Private Sub BtnDelete_Click(sender As Object, e As EventArgs) Handles BtnDelete.Click
         ' Delete checks permission with the last argument True, while save and expense editing
         ' pass False.
-        If Not FrmItem.IsItemChildMutationAllowed(SilaWorkspaceAuthorizationService.CurrentUserNumber(), UserDr, True) Then
+        If Not FrmItem.IsItemChildMutationAllowed(VelratoWorkspaceAuthorizationService.CurrentUserNumber(), UserDr, True) Then
             XtraMessageBox.Show("ليس لديك صلاحية تنفيذ العملية.", "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
         End If

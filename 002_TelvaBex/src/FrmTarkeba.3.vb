@@ -57,7 +57,7 @@ Partial Public Class FrmTarkeba
     ''' </summary>
     Private Sub Btn_copy_template_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BtnCopyTemplate.Click
 
-        If Not FrmItem.IsItemChildMutationAllowed(SilaWorkspaceAuthorizationService.CurrentUserNumber(), UserDr, False) Then
+        If Not FrmItem.IsItemChildMutationAllowed(VelratoWorkspaceAuthorizationService.CurrentUserNumber(), UserDr, False) Then
             DevExpress.XtraEditors.XtraMessageBox.Show(Me, "ليس لديك صلاحية تنفيذ العملية.",
             "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
@@ -226,7 +226,7 @@ Partial Public Class FrmTarkeba
             End If
             rtl.AddGridFilter(GridView1)
 
-            SilaReportFrame.Apply(pcl, rtl)
+            VelratoReportFrame.Apply(pcl, rtl)
             ps.ExportOptions.PrintPreview.DefaultFileName = "قالب تصنيع"
 
             ' The document is built before it is handed to the viewer.
@@ -268,7 +268,7 @@ Partial Public Class FrmTarkeba
                 ' the lookup dialog is open. It is checked again after the queries, before any
                 ' field is written.
                 Dim connectionAtOpen As String = If(OBJ.SQLconn Is Nothing, "", OBJ.SQLconn.ConnectionString)
-                keepSelection = SilaItemPickerEditorSupport.CaptureSelectionGuard(MontajName,
+                keepSelection = VelratoItemPickerEditorSupport.CaptureSelectionGuard(MontajName,
                     Function() Not IsDisposed AndAlso String.Equals(connectionAtOpen, If(OBJ.SQLconn Is Nothing, "", OBJ.SQLconn.ConnectionString)),
                     MontajID, MontajUnitID)
                 selectedItemID = 0

@@ -254,7 +254,7 @@ Partial Public Class FrmTree
             ' Spaces become % wildcards after escaping, so the words must appear in order with
             ' anything between them. For example "ab cd" gives the pattern %ab%cd%. The untrimmed
             ' text is used, so a leading space only adds an extra %.
-            Txty = SilaSqlText.EscapeLikeText(TreeName.Text).Replace(" ", "%")
+            Txty = VelratoSqlText.EscapeLikeText(TreeName.Text).Replace(" ", "%")
             Try
                 ' The clause starts with And and uses the alias b, so FillTree appends it to a
                 ' query that already has a WHERE and aliases TblTree as b.

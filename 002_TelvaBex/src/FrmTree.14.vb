@@ -256,7 +256,7 @@ Partial Public Class FrmTree
     ''' </summary>
     Private Sub InitializeAccountClassPicker()
         Try
-            AccountClassReady = VelratoAccountClassService.SchemaReady(VelratoFinancialStatementsSchemaService.ResolveConnectionString(""))
+            AccountClassReady = SilaAccountClassService.SchemaReady(VelratoFinancialStatementsSchemaService.ResolveConnectionString(""))
         Catch ex As Exception
             AccountClassReady = False
         End Try
@@ -313,7 +313,7 @@ Partial Public Class FrmTree
                 ' An account without a TreeID yet, such as a new one, resolves through its parent.
                 Dim treeKey As Long = If(TelvaBexModule.OBJ.ToDec(TreeID.Text, Nothing) > 0, CLng(TelvaBexModule.OBJ.ToDec(TreeID.Text, Nothing)), CLng(TelvaBexModule.OBJ.ToDec(TreeParentID.Text, Nothing)))
                 If treeKey > 0 Then
-                    resolvedClass = VelratoAccountClassService.ResolveClass(treeKey)
+                    resolvedClass = SilaAccountClassService.ResolveClass(treeKey)
                 End If
             Catch ex As Exception
                 resolvedClass = ""
@@ -357,7 +357,7 @@ Partial Public Class FrmTree
             BtnStorePrice.Visible = False
             If VelratoStoreAvailability.IsAvailable AndAlso Not String.IsNullOrEmpty(storeAccountConnection) AndAlso storeAccountConnection = TelvaBexModule.OBJ.SQLconn.ConnectionString Then
                 Try
-                    BtnStorePrice.Visible = VelratoStoreDesktop.Repository().CanEditAccountPrice(CLng(TelvaBexModule.OBJ.ToDec(TreeID.Text, Nothing)))
+                    BtnStorePrice.Visible = SilaStoreDesktop.Repository().CanEditAccountPrice(CLng(TelvaBexModule.OBJ.ToDec(TreeID.Text, Nothing)))
                 Catch ex As Exception
                     Trace.TraceWarning("Store account command unavailable: " & ex.Message)
                 End Try
@@ -370,8 +370,8 @@ Partial Public Class FrmTree
         ' changed since the button was shown.
         RefreshStoreAccountCommand()
         If BtnStorePrice.Visible Then
-            VelratoStoreDesktop.TryAction(Sub()
-                                           VelratoStoreDesktop.AccountPrice(Me, VelratoStoreDesktop.Repository(), CLng(TelvaBexModule.OBJ.ToDec(TreeID.Text, Nothing)))
+            SilaStoreDesktop.TryAction(Sub()
+                                           SilaStoreDesktop.AccountPrice(Me, SilaStoreDesktop.Repository(), CLng(TelvaBexModule.OBJ.ToDec(TreeID.Text, Nothing)))
                                        End Sub)
         End If
     End Sub

@@ -19,7 +19,7 @@ Partial Public Class FrmTree
         _chartBalanceCts = New CancellationTokenSource()
         Dim token As CancellationToken = _chartBalanceCts.Token
         Dim scope As String = ChartScopeIdentity()
-        Dim company As String = SilaReadOnlyDataLoader.CaptureCompanySource()
+        Dim company As String = VelratoReadOnlyDataLoader.CaptureCompanySource()
         Dim field As String = ActiveRegisterBalanceField
 
         PrepareRegisterFields(data)
@@ -77,7 +77,7 @@ Partial Public Class FrmTree
         Catch ex As Exception
             ' Cancellation is caught above and changes nothing. Only other failures are logged
             ' here.
-            SilaFailureDiagnostics.Capture(ex, "AccountCard.BranchBalances", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "AccountCard.BranchBalances", "", Nothing)
             If Not IsDisposed AndAlso Not Disposing AndAlso version = _chartBalanceVersion Then colTreeMelsavel.Caption = "الرصيد غير متاح"
         Finally
             ' This replaces the "…" placeholder for rows that received no value.
@@ -93,16 +93,16 @@ Partial Public Class FrmTree
         colCurrMelsavel.Caption = "رصيد فرع العمل"
         Dim accountID As Long = CLng(TelvaBexModule.OBJ.ToDec(TreeID.Text, Nothing))
         If accountID <= 0 OrElse IsDisposed OrElse Disposing Then Exit Function
-        If Not SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then
+        If Not VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then
             colCurrMelsavel.Caption = "الرصيد غير متاح"
             Exit Function
         End If
         Dim scope As String = ChartScopeIdentity()
-        Dim company As String = SilaReadOnlyDataLoader.CaptureCompanySource()
+        Dim company As String = VelratoReadOnlyDataLoader.CaptureCompanySource()
         ' Amounts are shown only when the user, the permission and the company source still match
         ' those captured for this card.
-        Dim authorized As Boolean = _cardBalanceActor = SilaWorkspaceAuthorizationService.CurrentUserNumber() AndAlso
-            _cardBalancePermission = SilaWorkspaceAuthorizationService.CurrentPermissionIdentity() AndAlso
+        Dim authorized As Boolean = _cardBalanceActor = VelratoWorkspaceAuthorizationService.CurrentUserNumber() AndAlso
+            _cardBalancePermission = VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity() AndAlso
             String.Equals(_cardBalanceSource, company, StringComparison.Ordinal)
         If Not authorized Then colCurrMelsavel.Caption = "الرصيد غير متاح" : Exit Function
         Try
@@ -121,7 +121,7 @@ Partial Public Class FrmTree
             colCurrMelsavel.Caption = Convert.ToString(balances.ExtendedProperties("ScopeLabel"))
             GridControl1.DataSource = balances
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "AccountCard.CurrencyBranchBalances", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "AccountCard.CurrencyBranchBalances", "", Nothing)
             If Not IsDisposed AndAlso Not Disposing AndAlso version = _currencyBalanceVersion Then
                 colCurrMelsavel.Caption = "الرصيد غير متاح"
             End If

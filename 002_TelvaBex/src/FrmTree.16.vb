@@ -157,7 +157,7 @@ Partial Public Class FrmTree
 									Not ReferenceEquals(TreeList1.DataSource, balanceSource) Then Return Nothing
 								' If any account lacks a balance, or the balances are not locally
 								' current, the whole column is dropped rather than printed partly.
-								showBalanceColumn = VelratoScopedAccountBalance.AreRegisterBalancesLocallyCurrent(printBalances) AndAlso
+								showBalanceColumn = SilaScopedAccountBalance.AreRegisterBalancesLocallyCurrent(printBalances) AndAlso
 									printBalanceTreeIds.All(Function(id) printBalances?.HasBalance(id) = True)
 							End If
 							PrepareRegisterFields(chartPrintSource)
@@ -172,7 +172,7 @@ Partial Public Class FrmTree
 								Next
 							End If
 							Dim chartPrintServiceScope = If(printBalances Is Nothing, Nothing, printBalances.Request)
-							Dim branchPrintLabel = VelratoScopedAccountBalance.PrintBranchName(chartPrintServiceScope)
+							Dim branchPrintLabel = SilaScopedAccountBalance.PrintBranchName(chartPrintServiceScope)
 
 							If showBalanceColumn Then
 								printTitle = printTitle & " — رصيد الحركات" & If(branchPrintLabel <> "", " — " & branchPrintLabel, "")

@@ -89,13 +89,13 @@ Partial Public Class FrmTree
         ' Any change in company source, user, permission, branch, currency, session, cost centre,
         ' currency mode or balance visibility gives a different string. A missing session gives an
         ' empty segment.
-        Return SilaReadOnlyDataLoader.CaptureCompanySource() & "|" & SilaWorkspaceAuthorizationService.CurrentUserNumber().ToString() & "|" & SilaWorkspaceAuthorizationService.CurrentPermissionIdentity() & "|" & Convert.ToString(CurrentBranchID) & "|" & Convert.ToString(SysCurrID) & "|" & If(VelratoSessionContext.Current Is Nothing, "", VelratoSessionContext.Current.CacheKey) & "|" & RegisterCostCenter.GetValueOrDefault().ToString() & "|" & CBool(IsSysMultiCurr).ToString() & "|" & ChartBalancesVisible().ToString()
+        Return VelratoReadOnlyDataLoader.CaptureCompanySource() & "|" & VelratoWorkspaceAuthorizationService.CurrentUserNumber().ToString() & "|" & VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity() & "|" & Convert.ToString(CurrentBranchID) & "|" & Convert.ToString(SysCurrID) & "|" & If(VelratoSessionContext.Current Is Nothing, "", VelratoSessionContext.Current.CacheKey) & "|" & RegisterCostCenter.GetValueOrDefault().ToString() & "|" & CBool(IsSysMultiCurr).ToString() & "|" & ChartBalancesVisible().ToString()
     End Function
 
     Private Function ChartBalancesVisible() As Boolean
         ' The amounts permission is checked first, so no later rule can show balances to a user
         ' without it.
-        If Not SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then Return False
+        If Not VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then Return False
         If TypeOf Me Is FrmChartOfAccounts Then Return colTreeMelsavel.Visible
         If SupportsCurrencyRegister Then Return True
         ' AndAlso binds tighter than OrElse, so balances are hidden when the tree is shown as a
@@ -113,7 +113,7 @@ Partial Public Class FrmTree
             colTreeMelsavel.ColumnEdit = expectedEditor
         End If
 
-        Dim coaBalanceVisible = TypeOf Me Is FrmChartOfAccounts AndAlso SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts()
+        Dim coaBalanceVisible = TypeOf Me Is FrmChartOfAccounts AndAlso VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts()
         Dim balanceVisible = If(TypeOf Me Is FrmChartOfAccounts, coaBalanceVisible, ChartBalancesVisible())
         ' On the chart of accounts with amounts allowed, the user's own show or hide choice is
         ' left as it is. In every other case the column is forced to match the permission.
@@ -153,9 +153,9 @@ Partial Public Class FrmTree
         ' before the refresh.
         For Each row As DataRow In data.Rows : row(ChartBalanceField) = DBNull.Value : Next
         ' Records which user, permission and company source this table was prepared for.
-        data.ExtendedProperties("BalanceActor") = SilaWorkspaceAuthorizationService.CurrentUserNumber()
-        data.ExtendedProperties("BalancePermission") = SilaWorkspaceAuthorizationService.CurrentPermissionIdentity()
-        data.ExtendedProperties("BalanceSource") = SilaReadOnlyDataLoader.CaptureCompanySource()
+        data.ExtendedProperties("BalanceActor") = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
+        data.ExtendedProperties("BalancePermission") = VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity()
+        data.ExtendedProperties("BalanceSource") = VelratoReadOnlyDataLoader.CaptureCompanySource()
         TreeList1.DataSource = data
         GuardChartBalanceColumns()
         ' Started only after the table is bound and the columns are set.

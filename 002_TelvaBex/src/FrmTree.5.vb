@@ -76,7 +76,7 @@ Partial Public Class FrmTree
         ' Only multi-line rows grow, and Max keeps the height from ever going below the tree's own
         ' height.
         If lines IsNot Nothing AndAlso lines.Count > 1 Then
-            e.NodeHeight = Math.Max(e.NodeHeight, VelratoAccountBalanceCellPainter.RowHeightFor(lines.Count, TreeList1.Appearance.Row.Font))
+            e.NodeHeight = Math.Max(e.NodeHeight, SilaAccountBalanceCellPainter.RowHeightFor(lines.Count, TreeList1.Appearance.Row.Font))
         End If
     End Sub
 
@@ -91,7 +91,7 @@ Partial Public Class FrmTree
         End If
         ' Handled takes the painter's result, so the grid draws the cell itself whenever the
         ' painter declines.
-        e.Handled = VelratoAccountBalanceCellPainter.Draw(e.Cache, e.Bounds, e.Appearance,
+        e.Handled = SilaAccountBalanceCellPainter.Draw(e.Cache, e.Bounds, e.Appearance,
                                                        VisibleRegisterLines(e.Node), rawBalance, e.CellText,
                                                        TreeList1.RightToLeft = System.Windows.Forms.RightToLeft.Yes)
     End Sub
@@ -147,10 +147,10 @@ Partial Public Class FrmTree
             End If
             ' The chart form reads balances by parent family. Other forms read only the listed
             ' account ids.
-            Return VelratoScopedAccountBalance.ReadChartFamilyBalancesAsync(
+            Return SilaScopedAccountBalance.ReadChartFamilyBalancesAsync(
                 source, authorizedParents, currencyId, RegisterCostCenter, RegisterHasMultipleCurrencies, token)
         End If
-        Return VelratoScopedAccountBalance.ReadRegisterBalancesAsync(
+        Return SilaScopedAccountBalance.ReadRegisterBalancesAsync(
             source,
             accountRows.Select(Function(row) CLng(row("TreeID"))).ToArray(),
             currencyId,
@@ -169,7 +169,7 @@ Partial Public Class FrmTree
         ' The identity is captured before the timer starts, so the first tick does not count as a
         ' change.
         _chartScopeIdentity = ChartScopeIdentity()
-        AddHandler VelratoBranchSession.WorkBranchChanged, AddressOf ChartBalanceScopeChanged
+        AddHandler SilaBranchSession.WorkBranchChanged, AddressOf ChartBalanceScopeChanged
         ' Branch changes arrive as an event. Other scope changes are caught by comparing the
         ' identity once a second.
         _chartScopeTimer = New Timer() With {.Interval = 1000}
@@ -232,7 +232,7 @@ Partial Public Class FrmTree
         End If
         ' The event is shared. Without removal it would keep this form reachable and keep calling
         ' into it.
-        RemoveHandler VelratoBranchSession.WorkBranchChanged, AddressOf ChartBalanceScopeChanged
+        RemoveHandler SilaBranchSession.WorkBranchChanged, AddressOf ChartBalanceScopeChanged
         If _chartScopeTimer IsNot Nothing Then
             _chartScopeTimer.Dispose()
         End If

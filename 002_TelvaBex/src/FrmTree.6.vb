@@ -314,9 +314,9 @@ Partial Public Class FrmTree
     Private Sub ConfigureSubLedgerChart()
         _subLedgerEnabled = False
         _subLedgerControls = New List(Of SilaSubLedgerControl)
-        If TempParentTreeID = 0 AndAlso VelratoSubLedgerDisplay.IsEnabledCached() Then
+        If TempParentTreeID = 0 AndAlso SilaSubLedgerDisplay.IsEnabledCached() Then
             Try
-                _subLedgerControls = VelratoSubLedgerControlService.LoadControls(OBJ.SQLconn.ConnectionString)
+                _subLedgerControls = SilaSubLedgerControlService.LoadControls(OBJ.SQLconn.ConnectionString)
                 _subLedgerEnabled = _subLedgerControls.Count > 0
             Catch
                 _subLedgerEnabled = False
@@ -346,12 +346,12 @@ Partial Public Class FrmTree
                 treeDt.Columns.Add("SubLedgerBadge", GetType(String))
             End If
 
-            Dim partyCounts As Dictionary(Of Long, Integer) = VelratoSubLedgerControlService.LoadPartyCounts(OBJ.SQLconn.ConnectionString, _subLedgerControls, VelratoSubLedgerControlService.ChartMode())
+            Dim partyCounts As Dictionary(Of Long, Integer) = SilaSubLedgerControlService.LoadPartyCounts(OBJ.SQLconn.ConnectionString, _subLedgerControls, SilaSubLedgerControlService.ChartMode())
             Dim hiddenNodes As HashSet(Of Long) = Nothing
             ' Hidden node ids are loaded only when sub-ledger parties are not being shown.
             ' Otherwise hiddenNodes stays Nothing and no row is removed.
             If Not ShowSubLedgerParties.Checked Then
-                hiddenNodes = VelratoSubLedgerControlService.LoadHiddenNodeIds(OBJ.SQLconn.ConnectionString)
+                hiddenNodes = SilaSubLedgerControlService.LoadHiddenNodeIds(OBJ.SQLconn.ConnectionString)
             End If
 
             ' Walks backwards because RemoveAt shifts the later rows down. Walking forwards would
@@ -370,7 +370,7 @@ Partial Public Class FrmTree
                     ' grouping.
                     Dim count = 0
                     partyCounts.TryGetValue(treeId, count)
-                    treeDr("SubLedgerBadge") = "حساب إجمالي — " & VelratoSubLedgerControlService.PartyTypeCaption(ctrl.PartyType) & " (حسابات تحليلية: " & count.ToString("n0") & ")"
+                    treeDr("SubLedgerBadge") = "حساب إجمالي — " & SilaSubLedgerControlService.PartyTypeCaption(ctrl.PartyType) & " (حسابات تحليلية: " & count.ToString("n0") & ")"
                 End If
             Next
             ' Commits the badge edits so the rows are left Unchanged after the view is adjusted.

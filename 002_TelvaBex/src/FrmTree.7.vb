@@ -26,7 +26,7 @@ Partial Public Class FrmTree
             ElseIf TempParentTreeID <> 0 Then
                 ' A blank EntryLicensePermission never grants access. It only helps when a
                 ' permission name is set and the licence allows it.
-                Dim licenseAllowed As Boolean = Not String.IsNullOrWhiteSpace(EntryLicensePermission) AndAlso SilaModuleAccessService.PermissionLicenseAllowed(EntryLicensePermission, False)
+                Dim licenseAllowed As Boolean = Not String.IsNullOrWhiteSpace(EntryLicensePermission) AndAlso VelratoModuleAccessService.PermissionLicenseAllowed(EntryLicensePermission, False)
                 If Not GlobalVariables.FormAccess("الحسابات", False) AndAlso Not licenseAllowed Then
                     XtraMessageBox.Show("عذراً... ترخيصك لايدعـم هذه الخدمـة, حاول ثانية أو اتصل بمسؤول النظام", "تنبيــه", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Me.Close()

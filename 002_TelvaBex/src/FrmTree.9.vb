@@ -157,7 +157,7 @@ Partial Public Class FrmTree
            document.Identity <> ChartOutputIdentity() OrElse
            Not ReferenceEquals(TreeList1.DataSource, document.SourceRows) OrElse
            document.SourceRows.Rows.Count <> document.SnapshotRows.Rows.Count OrElse
-           Not ListBalanceIdentityIsCurrent(document.SourceRows, SilaReadOnlyDataLoader.CaptureCompanySource()) Then Return False
+           Not ListBalanceIdentityIsCurrent(document.SourceRows, VelratoReadOnlyDataLoader.CaptureCompanySource()) Then Return False
 
         ' Snapshot and source rows are compared by position, so reordering rows in place also
         ' invalidates the document.
@@ -331,14 +331,14 @@ Partial Public Class FrmTree
     End Function
 
     Private Function TreeCostNameCached(treeCostId As Long) As String
-        Dim cached = SilaInvoiceStartupCache.GetTreeCostName(treeCostId)
+        Dim cached = VelratoInvoiceStartupCache.GetTreeCostName(treeCostId)
         ' An empty cached name falls back to the database lookup.
         If cached <> "" Then Return cached
         Return OBJ.GetValue("SELECT TreeCostName FROM TblTreeCost WHERE TreeCostID=" & treeCostId, "TreeCostName")
     End Function
 
     Private Function CurrencyNameCached(currId As Long) As String
-        Dim cached = SilaInvoiceStartupCache.GetCurrencyName(currId)
+        Dim cached = VelratoInvoiceStartupCache.GetCurrencyName(currId)
         ' An empty cached name falls back to the database lookup.
         If cached <> "" Then Return cached
         Return OBJ.GetValue("SELECT CurrName FROM TblCurrency WHERE CurrID=" & currId, "CurrName")

@@ -135,7 +135,7 @@ Partial Public Class FrmTreeHaraka
                     dt = dt.DefaultView.ToTable()
 
                     Dim Report As New Rpt_final_khedma
-                    SilaReportBranding.ApplyFooter(Report)
+                    VelratoReportBranding.ApplyFooter(Report)
                     Report.DataSource = dt
                     SetHospitalFinalKhedmaBindings(Report)
                     Report.Parameters("EnterNo").Value = EnterNo
@@ -171,11 +171,11 @@ Partial Public Class FrmTreeHaraka
                     ' The default currency name has "ال" removed before it is written into the
                     ' amount in words.
                     Report.Parameters("CharTotal").Value = OBJ.NumericStrings(txtTotal, ProgDr("defult_curr").ToString.Replace("ال", ""), "جـزء")
-                    Report.Parameters("name1").Value = SilaBranchInfoProvider.InfoValue(BranchID.Text, "Titel")
-                    Report.Parameters("name2").Value = SilaBranchInfoProvider.InfoValue(BranchID.Text, "SubTitel")
-                    Report.Parameters("address").Value = SilaBranchInfoProvider.InfoValue(BranchID.Text, "Adress")
+                    Report.Parameters("name1").Value = VelratoBranchInfoProvider.InfoValue(BranchID.Text, "Titel")
+                    Report.Parameters("name2").Value = VelratoBranchInfoProvider.InfoValue(BranchID.Text, "SubTitel")
+                    Report.Parameters("address").Value = VelratoBranchInfoProvider.InfoValue(BranchID.Text, "Adress")
                     Report.Parameters("UserName").Value = UserCaption
-                    Report.PicLogo.ImageUrl = Application.StartupPath & "\rsc\" & SilaBranchInfoProvider.InfoValue(BranchID.Text, "ImagePath")
+                    Report.PicLogo.ImageUrl = Application.StartupPath & "\rsc\" & VelratoBranchInfoProvider.InfoValue(BranchID.Text, "ImagePath")
 
                     ' The balance is taken from the journal for the account on this form, not the
                     ' dialog's account. It is limited to the same EnterNo when one is given, and

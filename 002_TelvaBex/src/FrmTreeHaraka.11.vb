@@ -76,8 +76,8 @@ Final:
     ''' swallow itself, so clearing does not reopen the lookup.
     ''' </summary>
     Private Sub TreeCostName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles TreeCostName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeCostName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
@@ -108,7 +108,7 @@ Final:
     End Sub
 
     Private Sub TreeCostName_Click(sender As Object, e As EventArgs) Handles TreeCostName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Return
         End If
         ' A plain click opens the lookup only when typing is disabled.
@@ -119,8 +119,8 @@ Final:
 
 
     Private Sub CurrName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles CurrName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             CurrName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Return
         End If
@@ -164,7 +164,7 @@ Final:
     End Sub
 
     Private Sub CurrName_Click(sender As Object, e As EventArgs) Handles CurrName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Return
         End If
         If Not CurrName.Properties.TextEditStyle = TextEditStyles.Standard Then
@@ -204,8 +204,8 @@ Final:
     Private Sub GarmetraAmalName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles GarmetraAmalName.ButtonClick
         ApplyStatementSelectionPolicy()
         If _canChooseGeneralAccount OrElse _openingStatementScope Is Nothing OrElse _openingStatementScope.WorkOrderID <= 0 Then
-            If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-                SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+            If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+                VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
                 GarmetraAmalName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
                 Return
             End If
@@ -240,7 +240,7 @@ Final:
     End Sub
 
     Private Sub GarmetraAmalName_Click(sender As Object, e As EventArgs) Handles GarmetraAmalName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Return
         End If
         If Not GarmetraAmalName.Properties.TextEditStyle = TextEditStyles.Standard Then

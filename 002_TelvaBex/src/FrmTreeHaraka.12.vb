@@ -274,7 +274,7 @@ Partial Public Class FrmTreeHaraka
         Catch ex As Exception
             ' On a failure, the rows already added are kept and the user is told to retry through
             ' the summary label.
-            SilaFailureDiagnostics.Capture(ex, "FrmTreeHaraka.FatoraDetailKeys", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "FrmTreeHaraka.FatoraDetailKeys", "", Nothing)
             ReportAdvancedSummary.Text = "تعذر تجهيز أصناف الفواتير؛ أعد المحاولة"
         End Try
         Return result
@@ -305,7 +305,7 @@ Partial Public Class FrmTreeHaraka
 
             Return True
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "FrmTreeHaraka.InvoiceDetails.All", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "FrmTreeHaraka.InvoiceDetails.All", "", Nothing)
             ReportAdvancedSummary.Text = "تعذر عرض أصناف الفواتير؛ أعد المحاولة"
             Return False
         End Try

@@ -41,7 +41,7 @@ Partial Public Class FrmTreeHaraka
             ' once the queries finish.
             Dim statementAuthorityIdentity As String = SilaAccountStatementQueryScope.CurrentAuthorityIdentity()
             Dim NativeConditionDetailsTreeID As String = StatementNativeCondition("a", "b", "DocumentID")
-            Dim NativeConditionDetailsBranch As String = SilaBranchScope.SelectedDocumentCondition("b.BranchID", BranchID.Text)
+            Dim NativeConditionDetailsBranch As String = VelratoBranchScope.SelectedDocumentCondition("b.BranchID", BranchID.Text)
 
 
             ' When the grid is empty and no currency is chosen, the currency picker opens if the
@@ -74,7 +74,7 @@ Partial Public Class FrmTreeHaraka
                 ' allows it, the form is reset instead of running an unbounded statement. Exit
                 ' Function still runs the Finally block.
                 If OBJ.ToDec(TreeID.Text) = 0 And OBJ.ToDec(TreeCostID.Text) = 0 AndAlso SilaDimensionTags.ToId(ProjectID.Text) = 0 AndAlso
-                   (Not SilaPartyLinkService.Active() OrElse SilaDimensionTags.ToId(PartyID.Text) = 0) AndAlso (_canChooseGeneralAccount OrElse Not _openingStatementScope.HasScope) Then BtnNew_Click(Nothing, Nothing) : Exit Function
+                   (Not VelratoPartyLinkService.Active() OrElse SilaDimensionTags.ToId(PartyID.Text) = 0) AndAlso (_canChooseGeneralAccount OrElse Not _openingStatementScope.HasScope) Then BtnNew_Click(Nothing, Nothing) : Exit Function
                 If OBJ.ToDec(TreeID.Text) <> 0 Then
                     ' =============================== تحديد المستوي اذا كان في مجموعة او بند فرعي =========================
                     Dim nodeData = Await OBJ.GetDataTableAsync("SELECT TreeLevel, CASE WHEN TreeID NOT IN (SELECT TreeParentID FROM TblTree) THEN 1 ELSE 0 END AS IsLeaf FROM TblTree WHERE TreeID=" & OBJ.ToDec(TreeID.Text))
@@ -120,8 +120,8 @@ Partial Public Class FrmTreeHaraka
             ' complete-totals queries are built from this narrower copy.
             Dim TempFilterWithoutNativeTree As String = TempFilterByBranchSarf
             TempFilterByBranchSarf = TempFilterByBranchSarf & NativeConditionDetailsTreeID
-            If SilaPartyLinkService.Active() AndAlso SilaDimensionTags.ToId(PartyID.Text) > 0 AndAlso OBJ.ToDec(TreeID.Text) = 0 Then
-                Dim partyTreeIds As List(Of Long) = SilaPartyLinkService.OwnedTreeIds(OBJ.SQLconn.ConnectionString, SilaDimensionTags.ToId(PartyID.Text))
+            If VelratoPartyLinkService.Active() AndAlso SilaDimensionTags.ToId(PartyID.Text) > 0 AndAlso OBJ.ToDec(TreeID.Text) = 0 Then
+                Dim partyTreeIds As List(Of Long) = VelratoPartyLinkService.OwnedTreeIds(OBJ.SQLconn.ConnectionString, SilaDimensionTags.ToId(PartyID.Text))
                 ' A party that owns no accounts gets 1=0, giving an empty statement rather than an
                 ' unrestricted one.
                 WhereTempCondition = WhereTempCondition & If(partyTreeIds.Count <> 0, " AND b.TreeID IN (" & String.Join(",", partyTreeIds) & ")", " AND 1=0")
@@ -439,7 +439,7 @@ Partial Public Class FrmTreeHaraka
             ' Execute the initial DataSet query on a background thread so the UI stays responsive.
             Dim statementRead As SilaAccountStatementReadSnapshot =
                 Await SilaAccountStatementQueryScope.ReadStatementAsync(
-                    SilaDocumentClassificationRuntime.DisplaySource(reportConnection), StrFinal, statementSuffix.ToArray(),
+                    VelratoDocumentClassificationRuntime.DisplaySource(reportConnection), StrFinal, statementSuffix.ToArray(),
                     SilaDocumentClassification.IsRestrictedSession
                 )
             Dim statementTable As DataTable = statementRead.Rows
@@ -468,7 +468,7 @@ Partial Public Class FrmTreeHaraka
                 If TempData.Tables(currentTable).Rows.Count > 0 Then
                     TreeMelsavelBefore = OBJ.ToDec(TempData.Tables(currentTable).Rows(0)("TreeMelsavel"))
                 End If
-                If TempData.Tables(currentTable).Rows.Count > 0 Then TreeMelsavelBeforenumber = SilaNumberOutputOnly.DecimalField(TempData.Tables(currentTable).Rows(0), "__Number_TreeMelsavel")
+                If TempData.Tables(currentTable).Rows.Count > 0 Then TreeMelsavelBeforenumber = VelratoNumberOutputOnly.DecimalField(TempData.Tables(currentTable).Rows(0), "__Number_TreeMelsavel")
                 currentTable += 1
             End If
             ' In a restricted session, the debit and credit of the restricted journals are
@@ -479,19 +479,19 @@ Partial Public Class FrmTreeHaraka
                     TempData.Tables(restrictedStatementQueryIndex).Rows(0)
                 SilaClassifiedStatementRows.AppendRestrictedAmounts(
                     statementTable,
-                    SilaNumberOutputOnly.DecimalField(restrictedRunningTotals, "__Number_Debit"),
-                    SilaNumberOutputOnly.DecimalField(restrictedRunningTotals, "__Number_Credit")
+                    VelratoNumberOutputOnly.DecimalField(restrictedRunningTotals, "__Number_Debit"),
+                    VelratoNumberOutputOnly.DecimalField(restrictedRunningTotals, "__Number_Credit")
                 )
             End If
             TreeMelsavelBtween = 0
             If TempData.Tables(currentTable).Rows.Count > 0 Then TreeMelsavelBtween = OBJ.ToDec(TempData.Tables(currentTable).Rows(0)("TreeMelsavel"), "n3")
-            If TempData.Tables(currentTable).Rows.Count > 0 Then TreeMelsavelBetweennumber = SilaNumberOutputOnly.DecimalField(TempData.Tables(currentTable).Rows(0), "__Number_TreeMelsavel")
+            If TempData.Tables(currentTable).Rows.Count > 0 Then TreeMelsavelBetweennumber = VelratoNumberOutputOnly.DecimalField(TempData.Tables(currentTable).Rows(0), "__Number_TreeMelsavel")
             currentTable += 1
 
             Dim TreeMojamAmalyat As Decimal = 0
             If TempData.Tables(currentTable).Rows.Count > 0 Then TreeMojamAmalyat = OBJ.ToDec(TempData.Tables(currentTable).Rows(0)("TreeMelsavel"), "n3")
             Dim TreeMojamAmalyatnumber As Decimal = 0
-            If TempData.Tables(currentTable).Rows.Count > 0 Then TreeMojamAmalyatnumber = SilaNumberOutputOnly.DecimalField(TempData.Tables(currentTable).Rows(0), "__Number_TreeMelsavel")
+            If TempData.Tables(currentTable).Rows.Count > 0 Then TreeMojamAmalyatnumber = VelratoNumberOutputOnly.DecimalField(TempData.Tables(currentTable).Rows(0), "__Number_TreeMelsavel")
             ' ' =========================================================================
             ' ' ==================================== اضافة السطر الاول والاخير المؤقت =================================
             ' =========================================================================
@@ -542,7 +542,7 @@ Partial Public Class FrmTreeHaraka
                 Dim runningBalance As Decimal = 0
                 ' Single-pass running balance.
                 For ipik As Integer = 0 To statementTable.Rows.Count - 1
-                    runningBalance += SilaNumberOutputOnly.DecimalField(statementTable.Rows(ipik), "__Number_ma") - SilaNumberOutputOnly.DecimalField(statementTable.Rows(ipik), "__Number_da")
+                    runningBalance += VelratoNumberOutputOnly.DecimalField(statementTable.Rows(ipik), "__Number_ma") - VelratoNumberOutputOnly.DecimalField(statementTable.Rows(ipik), "__Number_da")
                     statementTable.Rows(ipik)("__Number_Melsavel") = runningBalance
                     Dim currMaLine As Decimal = OBJ.ToDec(statementTable.Rows(ipik)("ma"))
                     Dim currDaLine As Decimal = OBJ.ToDec(statementTable.Rows(ipik)("da"))
@@ -566,7 +566,7 @@ Partial Public Class FrmTreeHaraka
                 Not String.Equals(reportConnection, OBJ.SQLconn.ConnectionString, StringComparison.Ordinal) OrElse
                 hospColumns <> HospitalColumns OrElse
                 Not String.Equals(statementAuthorityIdentity, SilaAccountStatementQueryScope.CurrentAuthorityIdentity(), StringComparison.Ordinal) OrElse
-                Not String.Equals(NativeConditionDetailsBranch, SilaBranchScope.SelectedDocumentCondition("b.BranchID", BranchID.Text), StringComparison.Ordinal) Then
+                Not String.Equals(NativeConditionDetailsBranch, VelratoBranchScope.SelectedDocumentCondition("b.BranchID", BranchID.Text), StringComparison.Ordinal) Then
                 GridControl1.DataSource = Nothing : _scopedFinalBalanceSql = "" : _scopedFinalCurrenciesSql = "" : Exit Function
             End If
             _statementFullBalanceAvailable = statementTotals.IsComplete
@@ -590,7 +590,7 @@ Partial Public Class FrmTreeHaraka
             BindStatementWithFatoraDetails(statementTable, detailKeysTable)
 
 
-            SilaNumberOutputOnly.HideAliases(
+            VelratoNumberOutputOnly.HideAliases(
     GridView1,
     "__Number_ma",
     "__Number_da",

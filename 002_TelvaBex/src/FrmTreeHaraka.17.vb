@@ -35,7 +35,7 @@ Partial Public Class FrmTreeHaraka
             If IsNothing(dt) OrElse dt.Rows.Count = 0 Then Exit Sub
 
             Dim report As New Rpt_com_motalaba()
-            SilaReportBranding.ApplyFooter(report)
+            VelratoReportBranding.ApplyFooter(report)
             report.DataSource = dt
             Dim Titel As String = TreeName.Text
             Try
@@ -51,11 +51,11 @@ Partial Public Class FrmTreeHaraka
             report.Parameters("titel").Value = "كـشـف مطالبة لـشـركـة : " & Titel & If(name_com.Trim <> "", " / " & name_com, "")
             report.Parameters("FromDate").Value = Me.FromDate.EditValue
             report.Parameters("ToDate").Value = Me.ToDate.EditValue
-            report.Parameters("name1").Value = SilaBranchInfoProvider.InfoValue(Me.BranchID.Text, "Titel")
-            report.Parameters("name2").Value = SilaBranchInfoProvider.InfoValue(Me.BranchID.Text, "SubTitel")
-            report.Parameters("address").Value = SilaBranchInfoProvider.InfoValue(Me.BranchID.Text, "Adress")
+            report.Parameters("name1").Value = VelratoBranchInfoProvider.InfoValue(Me.BranchID.Text, "Titel")
+            report.Parameters("name2").Value = VelratoBranchInfoProvider.InfoValue(Me.BranchID.Text, "SubTitel")
+            report.Parameters("address").Value = VelratoBranchInfoProvider.InfoValue(Me.BranchID.Text, "Adress")
             report.Parameters("UserName").Value = UserCaption
-            report.PicLogo.ImageUrl = Application.StartupPath & "\rsc\" & SilaBranchInfoProvider.InfoValue(Me.BranchID.Text, "ImagePath")
+            report.PicLogo.ImageUrl = Application.StartupPath & "\rsc\" & VelratoBranchInfoProvider.InfoValue(Me.BranchID.Text, "ImagePath")
             ' This is logged before the viewer opens, so it is recorded even if nothing is
             ' printed.
             Call SetUserHistory(0, 0, "طباعة تقرير", "طباعة [ كشف مطالبة ] للحساب: [ " & Me.TreeName.Text.Trim() & " ]  عند الساعة: " & Now & " ")

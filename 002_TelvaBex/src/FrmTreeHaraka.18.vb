@@ -65,9 +65,9 @@ Partial Public Class FrmTreeHaraka
 
                 If OBJ.ToDec(TreeCostID.Text) <> 0 Then WhereStm_1 &= " AND Z.TreeCostID=" & OBJ.ToDec(TreeCostID.Text) : WhereStm_2 &= " AND a.TreeCostID=" & OBJ.ToDec(TreeCostID.Text)
                 WhereStm_1 &= SilaDimensionTags.ProjectCondition("z.ProjectID", ProjectID.Text)
-                WhereStm_1 &= SilaBranchScope.SelectedDocumentCondition("z.BranchID", BranchID.Text)
+                WhereStm_1 &= VelratoBranchScope.SelectedDocumentCondition("z.BranchID", BranchID.Text)
                 WhereStm_2 &= SilaDimensionTags.ProjectCondition("a.ProjectID", ProjectID.Text)
-                WhereStm_2 &= SilaBranchScope.SelectedDocumentCondition("a.BranchID", BranchID.Text)
+                WhereStm_2 &= VelratoBranchScope.SelectedDocumentCondition("a.BranchID", BranchID.Text)
                 WhereStm_1 &= " AND EXISTS(SELECT 1 FROM TblQaidNo scopeHeader WHERE scopeHeader.DocumentID=z.FatoraID AND scopeHeader.DocumentType=z.DocumentType " & StatementNativeCondition("scopeHeader", "z", "FatoraID") & ")"
                 WhereStm_2 &= " AND EXISTS(SELECT 1 FROM TblQaidNo scopeHeader WHERE scopeHeader.DocumentID=a.FatoraID AND scopeHeader.DocumentType=a.DocumentType " & StatementNativeCondition("scopeHeader", "a", "FatoraID") & ")"
 
@@ -184,7 +184,7 @@ Partial Public Class FrmTreeHaraka
                         Dim BranchAdress_2 As String = ""
                         Dim BranchLogoSetting As String = ""
 
-                        Dim dtBranch As DataTable = SilaBranchInfoProvider.ReadInfo(BranchID.Text)
+                        Dim dtBranch As DataTable = VelratoBranchInfoProvider.ReadInfo(BranchID.Text)
                         If IsNothing(dtBranch) = False Then
                             If dtBranch.Rows.Count > 0 Then
                                 BranchTitel = dtBranch.Rows(0)("Titel").ToString

@@ -29,7 +29,7 @@ Partial Public Class FrmTreeHaraka
             Return _hospitalColumnsRequested AndAlso
                    SilaAccountStatementMedicalPolicy.IsReportKey(HospitalReportPermissionKey) AndAlso
                    SilaAccountStatementMedicalPolicy.CanEnrich(True,
-                                                              SilaModuleAccessService.ScopeAvailable("Hospital"),
+                                                              VelratoModuleAccessService.ScopeAvailable("Hospital"),
                                                               HospitalReportPermissionKey,
                                                               SilaPermissionEvaluator.CanExecute(HospitalReportPermissionKey, False))
         End Get
@@ -80,7 +80,7 @@ Partial Public Class FrmTreeHaraka
         Return Not String.IsNullOrEmpty(_appliedSearchFilterKey) AndAlso
                String.Equals(_appliedSearchFilterKey, CurrentSearchFilterKey(), StringComparison.Ordinal) AndAlso
                String.Equals(_statementAuthorityIdentity, SilaAccountStatementQueryScope.CurrentAuthorityIdentity(), StringComparison.Ordinal) AndAlso
-               String.Equals(_statementBranchCondition, SilaBranchScope.SelectedDocumentCondition("b.BranchID", BranchID.Text), StringComparison.Ordinal)
+               String.Equals(_statementBranchCondition, VelratoBranchScope.SelectedDocumentCondition("b.BranchID", BranchID.Text), StringComparison.Ordinal)
     End Function
 
     Private Function StatementEndDateText() As String
@@ -112,7 +112,7 @@ Partial Public Class FrmTreeHaraka
         If scopePredicate.Failed OrElse (Not scopePredicate.Unrestricted AndAlso scopePredicate.Branches.Count = 0) Then
             Throw New UnauthorizedAccessException("صلاحية عرض حركات الحساب غير متاحة الآن.")
         End If
-        Return SilaAccountStatementQueryScope.NativeCondition(scopePredicate, SilaWorkspaceAuthorizationService.CurrentUserNumber(), headerAlias, lineAlias, lineDocumentIdField)
+        Return SilaAccountStatementQueryScope.NativeCondition(scopePredicate, VelratoWorkspaceAuthorizationService.CurrentUserNumber(), headerAlias, lineAlias, lineDocumentIdField)
     End Function
 
     Friend ReadOnly Property FatoraDetailsQueryCount As Integer
@@ -284,7 +284,7 @@ Partial Public Class FrmTreeHaraka
         Dim sql = scope.QaidConstraint("q.TreeID", "q.GarmetraAmalID") &
                   StatementScopeQaidConstraint("q.TreeID", "q.GarmetraAmalID") &
                   StatementNativeCondition("n", "q") &
-                  SilaBranchScope.SelectedDocumentCondition("q.BranchID", BranchID.Text) &
+                  VelratoBranchScope.SelectedDocumentCondition("q.BranchID", BranchID.Text) &
                   SilaDimensionTags.ProjectCondition("q.ProjectID", ProjectID.Text)
         If SilaDimensionTags.ToId(TreeCostID.Text) > 0 Then sql &= " AND q.TreeCostID=" & SilaDimensionTags.ToId(TreeCostID.Text)
         If SilaDimensionTags.ToId(CurrID.Text) > 0 Then sql &= " AND q.CurrID=" & SilaDimensionTags.ToId(CurrID.Text)

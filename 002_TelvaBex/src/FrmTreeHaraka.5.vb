@@ -44,11 +44,11 @@ Partial Public Class FrmTreeHaraka
         End If
         If ProjectName.Enabled AndAlso ReportLayoutProjectName.Visibility = DevExpress.XtraLayout.Utils.LayoutVisibility.Always Then
             ProjectID.Text = If(InitialReportProject > 0, InitialReportProject.ToString(CultureInfo.InvariantCulture), "")
-            ProjectName.Text = VelratoDimensionUi.ProjectName(InitialReportProject)
+            ProjectName.Text = SilaDimensionUi.ProjectName(InitialReportProject)
         End If
         If BranchName.Enabled AndAlso ReportLayoutBranchName.Visibility = DevExpress.XtraLayout.Utils.LayoutVisibility.Always Then
             BranchID.Text = If(InitialReportBranch > 0, InitialReportBranch.ToString(CultureInfo.InvariantCulture), "")
-            BranchName.Text = VelratoDimensionUi.BranchName(InitialReportBranch)
+            BranchName.Text = SilaDimensionUi.BranchName(InitialReportBranch)
         End If
     End Sub
 
@@ -94,7 +94,7 @@ Partial Public Class FrmTreeHaraka
         GridView1.Columns(colMelsavel.FieldName).Summary.Add(Gcs)
 
         ' If the work-order filter is not applied, the stale state text is cleared.
-        If Not VelratoReportDimensions.ApplyWorkOrderLayoutFilter(GarmetraAmalID, GarmetraAmalName, ReportLayoutGarmetraAmalName) Then GarmetraAmalState.Text = ""
+        If Not SilaReportDimensions.ApplyWorkOrderLayoutFilter(GarmetraAmalID, GarmetraAmalName, ReportLayoutGarmetraAmalName) Then GarmetraAmalState.Text = ""
         If IsSysMultiCurr = False Then
             GridView1.Columns.ColumnByName(colCurrName.Name).Visible = False
             GridView1.Columns.ColumnByName(colCurrSarf.Name).Visible = False
@@ -103,13 +103,13 @@ Partial Public Class FrmTreeHaraka
         SetHospitalColumnsVisible()
         InitializeStatementSelectionScope()
 
-        VelratoPartyFilterUi.ApplyPartyLayoutFilter(PartyID, PartyName, ReportLayoutPartyName, Sub()
+        SilaPartyFilterUi.ApplyPartyLayoutFilter(PartyID, PartyName, ReportLayoutPartyName, Sub()
                                                                                             TreeID.Text = ""
                                                                                             TreeName.Text = ""
                                                                                         End Sub)
-        VelratoDimensionUi.ApplyProjectLayoutFilter(ProjectID, ProjectName, ReportLayoutProjectName)
+        SilaDimensionUi.ApplyProjectLayoutFilter(ProjectID, ProjectName, ReportLayoutProjectName)
         InitializeStatementBranchFilter()
-        VelratoReportDimensions.ApplyCostCenterLayoutFilter(TreeCostID, TreeCostName, ReportLayoutTreeCostName)
+        SilaReportDimensions.ApplyCostCenterLayoutFilter(TreeCostID, TreeCostName, ReportLayoutTreeCostName)
         EnsureReportShell()
 
         ' The form is reset first so that the drilldown filters applied next are not wiped by the
@@ -151,7 +151,7 @@ Partial Public Class FrmTreeHaraka
         End If
         ' A preselected work order is only loaded when work orders are visible and a matching row
         ' exists.
-        If TempGarmetraAmalID <> 0 AndAlso VelratoReportDimensions.WorkOrdersVisible() Then
+        If TempGarmetraAmalID <> 0 AndAlso SilaReportDimensions.WorkOrdersVisible() Then
             Dim GarmetraAmalTable As DataTable = OBJ.GetDataTable("SELECT * FROM TblGarmetraAmal WHERE GarmetraAmalID=" & OBJ.ToDec(TempGarmetraAmalID, Nothing) & " AND DocumentType=" & OBJ.ToDec(TempGarmetraAmalDocumentType, Nothing) & "")
             If Not IsNothing(GarmetraAmalTable) AndAlso GarmetraAmalTable.Rows.Count > 0 Then
                 GarmetraAmalID.Text = GarmetraAmalTable.Rows(0)("GarmetraAmalID")
@@ -220,7 +220,7 @@ Partial Public Class FrmTreeHaraka
         ReportActionBtnPrintMotalaba.Visibility = If(motalabaEnabled, DevExpress.XtraBars.BarItemVisibility.Always, DevExpress.XtraBars.BarItemVisibility.Never)
         BtnPrintMotalaba.Enabled = motalabaEnabled
         ReportHospitalFilters.Visibility = If(HospitalColumns, DevExpress.XtraLayout.Utils.LayoutVisibility.Always, DevExpress.XtraLayout.Utils.LayoutVisibility.Never)
-        VelratoReportDimensions.ApplyDimensionColumns(GridView1, {colTreeCostName}, {colProjectName}, Nothing, {colBranchName})
+        SilaReportDimensions.ApplyDimensionColumns(GridView1, {colTreeCostName}, {colProjectName}, Nothing, {colBranchName})
         ' A changed mode rebuilds the order from StatementColumnOrder; an unchanged one keeps the
         ' current order and only recomputes widths.
         If columnStateChanged Then ColumnPlan().ApplyOrder() Else ColumnPlan().Fit()
@@ -254,9 +254,9 @@ Partial Public Class FrmTreeHaraka
             column.Visible = True
         Next
         colDocumentTypeName.Visible = Not hospital
-        colTreeCostName.Visible = VelratoReportDimensions.CostCentersVisible()
-        colProjectName.Visible = VelratoReportDimensions.ProjectsVisible()
-        colBranchName.Visible = VelratoReportDimensions.BranchesVisible()
+        colTreeCostName.Visible = SilaReportDimensions.CostCentersVisible()
+        colProjectName.Visible = SilaReportDimensions.ProjectsVisible()
+        colBranchName.Visible = SilaReportDimensions.BranchesVisible()
         colCurrName.Visible = (Not hospital) AndAlso IsSysMultiCurr
         colCurrSarf.Visible = (Not hospital) AndAlso IsSysMultiCurr
         For Each column In {colEnterNo, colVisitFatra, colPayMethodName, colPayChannelName, colSickName, colEiadaName, colDocName, colComName}

@@ -27,7 +27,7 @@ Partial Public Class FrmTreeHaraka
     Private Function StatementSubject() As String
         ' The party name is used only when the link service is active and PartyID resolves to a
         ' positive id. Otherwise the account name is used, even if PartyName still holds text.
-        If SilaPartyLinkService.Active AndAlso SilaDimensionTags.ToId(PartyID.Text) > 0 Then
+        If VelratoPartyLinkService.Active AndAlso SilaDimensionTags.ToId(PartyID.Text) > 0 Then
             Return PartyName.Text.Trim
         End If
         Return TreeName.Text.Trim

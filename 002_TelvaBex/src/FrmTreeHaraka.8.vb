@@ -249,13 +249,13 @@ Partial Public Class FrmTreeHaraka
         ' but details not loaded, the grid link below prints its own detail views instead.
         If ChShowFatoraDetails.IsOn AndAlso _allFatoraDetailsLoaded Then
             ' Detail mode draws the statement rows and their Fatora details itself.
-            Return VelratoGridPrint.CreateOptInDetailLink(AddressOf DrawStatementWithFatoraDetails, info)
+            Return SilaGridPrint.CreateOptInDetailLink(AddressOf DrawStatementWithFatoraDetails, info)
         End If
 
         Dim p As New PrintingSystem, link As New PrintableComponentLink(p)
         p.Links.Add(link)
         link.Component = GridControl1
-        VelratoGridPrint.PrepareRightToLeft(link) 'MUST BE BEFORE ColumnRuls
+        SilaGridPrint.PrepareRightToLeft(link) 'MUST BE BEFORE ColumnRuls
         ColumnPlan.PreparePrint(link)
         link.RightToLeftLayout = True
         VelratoReportFrame.Apply(link, info)

@@ -31,7 +31,7 @@ Partial Public Class FrmTreeHaraka
             ' invoice. If the user may not view that form type, the journal entry opens instead.
             If _FNo = 11 AndAlso _QaidID > 0 Then
                 Try
-                    Dim znRef = VelratoMarbleTools.ResolveAccrualInvoice(_QaidID)
+                    Dim znRef = SilaMarbleTools.ResolveAccrualInvoice(_QaidID)
                     If znRef IsNot Nothing Then
                         If VelratoPermissionEvaluator.CanExecuteDocument(znRef.FormType, "View", False) Then
                             _FNo = znRef.FormType
@@ -121,7 +121,7 @@ Partial Public Class FrmTreeHaraka
 
             ' The reference-document handler gets the first chance to open the document. When it
             ' returns True, none of the forms below is shown.
-            If VelratoReferenceDocuments.Open(_FNo, _D, _ID, Me) Then Return
+            If SilaReferenceDocuments.Open(_FNo, _D, _ID, Me) Then Return
             ' These invoice-style form types all share FrmFatora. Types 7 and 24 are tested before
             ' this and open their own stock-count forms.
             Dim _IsFatora = _FNo = 1 Or _FNo = 2 Or _FNo = 3 Or _FNo = 4 Or _FNo = 5 Or _FNo = 6 Or

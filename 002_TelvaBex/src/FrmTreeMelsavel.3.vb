@@ -37,11 +37,11 @@ Partial Public Class FrmTreeMelsavel
         GridView1.Columns.ColumnByName(ColMelsavelDa.Name).Visible = False
         If ProgDr("TreeType") = 1 Then GridView1.Columns.ColumnByName(colTreeParentName.Name).Visible = False
 
-        VelratoDimensionUi.ApplyProjectLayoutFilter(ProjectID, ProjectName, ReportLayoutProjectName)
+        SilaDimensionUi.ApplyProjectLayoutFilter(ProjectID, ProjectName, ReportLayoutProjectName)
         InitializeBalanceBranchFilter()
-        AddHandler VelratoBranchSession.WorkBranchChanged, AddressOf BalanceWorkBranchChanged
+        AddHandler SilaBranchSession.WorkBranchChanged, AddressOf BalanceWorkBranchChanged
         _balanceBranchHook = True
-        VelratoReportDimensions.ApplyCostCenterLayoutFilter(TreeCostID, TreeCostName, ReportLayoutTreeCostName)
+        SilaReportDimensions.ApplyCostCenterLayoutFilter(TreeCostID, TreeCostName, ReportLayoutTreeCostName)
 
         EnforceBalanceColumnRules()
         ColumnPlan()
@@ -58,11 +58,11 @@ Partial Public Class FrmTreeMelsavel
     End Sub
 
     Private Sub InitializeBalanceBranchFilter()
-        Dim enabled = VelratoDimensionUi.WireBranchFilter(BranchID, BranchName)
+        Dim enabled = SilaDimensionUi.WireBranchFilter(BranchID, BranchName)
         Dim singleBranch = False
-        VelratoDimensionUi.ResetDocumentBranch(BranchID, BranchName)
+        SilaDimensionUi.ResetDocumentBranch(BranchID, BranchName)
         If enabled Then
-            Using branches = VelratoBranchSession.AvailableBranches(OBJ.SQLconn.ConnectionString)
+            Using branches = SilaBranchSession.AvailableBranches(OBJ.SQLconn.ConnectionString)
                 ' A single branch makes the picker read-only. The picker is shown only when
                 ' filtering is wired and at least one branch is available.
                 singleBranch = branches.Rows.Count = 1
@@ -97,7 +97,7 @@ Partial Public Class FrmTreeMelsavel
     ''' also bumps the search version to invalidate pending output.
     ''' </summary>
     Private Sub BalanceReportDisposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
-        If _balanceBranchHook Then RemoveHandler VelratoBranchSession.WorkBranchChanged, AddressOf BalanceWorkBranchChanged
+        If _balanceBranchHook Then RemoveHandler SilaBranchSession.WorkBranchChanged, AddressOf BalanceWorkBranchChanged
         _balanceBranchHook = False
         _balanceSearchVersion += 1
     End Sub
@@ -151,7 +151,7 @@ Partial Public Class FrmTreeMelsavel
     ''' </summary>
     Private Function BalanceOutputIsCurrent() As Boolean
         If _balanceReport Is Nothing OrElse _balanceFilterKey <> BalanceFilterKey() OrElse
-           Not VelratoScopedAccountBalance.IsAccountReportCurrent(_balanceReport) Then
+           Not SilaScopedAccountBalance.IsAccountReportCurrent(_balanceReport) Then
             ClearBalanceReport()
             Return False
         End If
@@ -162,10 +162,10 @@ Partial Public Class FrmTreeMelsavel
 
         OBJ.ClearControls(Me, "CLEAR")
         ClearBalanceReport()
-        VelratoDimensionUi.ResetDocumentBranch(BranchID, BranchName)
-        If Not IsNothing(UserDr) AndAlso VelratoBranchSession.UserCostCentreFilter <> 0 Then
-            TreeCostID.Text = VelratoBranchSession.UserCostCentreFilter
-            TreeCostName.Text = OBJ.GetValue("SELECT TreeCostName FROM TblTreeCost WHERE TreeCostID=" & VelratoBranchSession.UserCostCentreFilter, "TreeCostName")
+        SilaDimensionUi.ResetDocumentBranch(BranchID, BranchName)
+        If Not IsNothing(UserDr) AndAlso SilaBranchSession.UserCostCentreFilter <> 0 Then
+            TreeCostID.Text = SilaBranchSession.UserCostCentreFilter
+            TreeCostName.Text = OBJ.GetValue("SELECT TreeCostName FROM TblTreeCost WHERE TreeCostID=" & SilaBranchSession.UserCostCentreFilter, "TreeCostName")
         End If
 
 
@@ -176,7 +176,7 @@ Partial Public Class FrmTreeMelsavel
         Else
             TreeCostName.Enabled = True
         End If
-        VelratoReportDimensions.ResetCostCenterFilter(TreeCostID, TreeCostName)
+        SilaReportDimensions.ResetCostCenterFilter(TreeCostID, TreeCostName)
         HesabType.SelectedIndex = 0
         GridView1.Columns.ColumnByName(ColMelsavelMa.Name).Visible = False
         GridView1.Columns.ColumnByName(ColMelsavelDa.Name).Visible = False
@@ -225,7 +225,7 @@ Partial Public Class FrmTreeMelsavel
         Dim printableComponentLink1 As New DevExpress.XtraPrinting.PrintableComponentLink(ps)
         ps.Links.Add(printableComponentLink1)
         printableComponentLink1.Component = GridControl1
-        VelratoGridPrint.PrepareRightToLeft(printableComponentLink1)
+        SilaGridPrint.PrepareRightToLeft(printableComponentLink1)
         ColumnPlan().PreparePrint(printableComponentLink1)
         printableComponentLink1.RightToLeftLayout = True
         VelratoReportFrame.Apply(printableComponentLink1, BuildPrintFrame(company))

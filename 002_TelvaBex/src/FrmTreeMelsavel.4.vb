@@ -255,12 +255,12 @@ Partial Public Class FrmTreeMelsavel
                     ' repeated. If it was not, Phone is reset to Nothing and then filled by
                     ' TryResolve.
                     If AccountId > 0 AndAlso
-                       VelratoWhatsAppRecipientPhoneWorkflow.NeedsPhone(String.Empty, Phone) AndAlso
+                       SilaWhatsAppRecipientPhoneWorkflow.NeedsPhone(String.Empty, Phone) AndAlso
                        Not ResolvedNumbersByAccount.TryGetValue(AccountId, Phone) Then
                         Dim AccountPhone As SilaWhatsAppAccountPhone = Runtime.ReadAccountPhone(AccountId)
                         ' If the phone cannot be resolved, for example because the editor was
                         ' dismissed, the whole command stops before anything is queued.
-                        If Not VelratoWhatsAppRecipientPhoneWorkflow.TryResolve(AccountPhone.CountryCode, AccountPhone.MobileNo, DebtRow.SMS_TreeName, Function(AccountName) FrmWhatsAppRecipientEditor.RequestAccountPhone(Me, AccountName), Phone) Then Return
+                        If Not SilaWhatsAppRecipientPhoneWorkflow.TryResolve(AccountPhone.CountryCode, AccountPhone.MobileNo, DebtRow.SMS_TreeName, Function(AccountName) FrmWhatsAppRecipientEditor.RequestAccountPhone(Me, AccountName), Phone) Then Return
                         ResolvedNumbersByAccount(AccountId) = Phone
                     End If
                     ' Including the row handle keeps ids distinct when one account appears on

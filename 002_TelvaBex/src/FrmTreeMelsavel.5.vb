@@ -54,20 +54,20 @@ Partial Public Class FrmTreeMelsavel
 
             ' When ToDate is empty, the as-of date falls back to today. Math.Max turns a missing
             ' selection (-1) into 0.
-            Dim selection = New VelratoAccountBalanceReportSelection(OBJ.ToDec(TreeID.Text), OBJ.ToDec(TreeParentLevel.Text), OBJ.ToDec(TreeLevel.Text), CLng(OBJ.ToDec(SelectedTreeID)) <> 0, UserDr Is Nothing OrElse OBJ.ToDec(UserDr("ShowHideTree")) <> 0, TreeGroup.Text.Trim, currencyText, aging, If(Not ToDate.EditValue Is Nothing, CDate(ToDate.DateTime).Date, Date.Today), Date.Today, Math.Max(0, HesabType.SelectedIndex), ShowZeroMelsavel.Checked)
+            Dim selection = New SilaAccountBalanceReportSelection(OBJ.ToDec(TreeID.Text), OBJ.ToDec(TreeParentLevel.Text), OBJ.ToDec(TreeLevel.Text), CLng(OBJ.ToDec(SelectedTreeID)) <> 0, UserDr Is Nothing OrElse OBJ.ToDec(UserDr("ShowHideTree")) <> 0, TreeGroup.Text.Trim, currencyText, aging, If(Not ToDate.EditValue Is Nothing, CDate(ToDate.DateTime).Date, Date.Today), Date.Today, Math.Max(0, HesabType.SelectedIndex), ShowZeroMelsavel.Checked)
             Dim costFilter As Long? = Nothing
             Dim projectFilter As Long? = Nothing
             If OBJ.ToDec(TreeCostID.Text) > 0 Then costFilter = OBJ.ToDec(TreeCostID.Text)
             If OBJ.ToDec(ProjectID.Text) > 0 Then projectFilter = OBJ.ToDec(ProjectID.Text)
-            Dim result = Await VelratoScopedAccountBalance.ReadAccountReportAsync(OBJ.SQLconn.ConnectionString, selection, currencyId, SysCurrID, OBJ.ToDec(BranchID.Text), rangeStart, rangeEnd, costFilter, projectFilter)
+            Dim result = Await SilaScopedAccountBalance.ReadAccountReportAsync(OBJ.SQLconn.ConnectionString, selection, currencyId, SysCurrID, OBJ.ToDec(BranchID.Text), rangeStart, rangeEnd, costFilter, projectFilter)
             ' Drop the result if the form closed, a newer search began, or any filter changed
             ' while the query ran. Otherwise an older response could overwrite a newer report.
-            If IsDisposed OrElse Disposing OrElse startedVersion <> _balanceSearchVersion OrElse startedFilterKey <> BalanceFilterKey() OrElse Not VelratoScopedAccountBalance.IsAccountReportLocallyCurrent(result) Then Exit Function
+            If IsDisposed OrElse Disposing OrElse startedVersion <> _balanceSearchVersion OrElse startedFilterKey <> BalanceFilterKey() OrElse Not SilaScopedAccountBalance.IsAccountReportLocallyCurrent(result) Then Exit Function
             _balanceReport = result
             _balanceFilterKey = startedFilterKey
             _balanceAging = aging
             Dim scopeParts As New List(Of String)
-            Dim branchName As String = VelratoScopedAccountBalance.PrintBranchName(result)
+            Dim branchName As String = SilaScopedAccountBalance.PrintBranchName(result)
             If branchName <> "" Then scopeParts.Add(branchName)
             If costFilter.HasValue Then scopeParts.Add("مركز التكلفة: " & TreeCostName.Text)
             If projectFilter.HasValue Then scopeParts.Add("المشروع: " & ProjectName.Text)
@@ -159,7 +159,7 @@ Partial Public Class FrmTreeMelsavel
             ' For example, 1200 ids are read as chunks of 500, 500 and 200.
             For offset = 0 To treeIds.Length - 1 Step 500
                 Dim chunk = treeIds.Skip(offset).Take(500).ToArray()
-                Dim chunkMarkers = Await VelratoScopedAccountBalance.ReadOtherBalanceMarkersAsync(connectionString, chunk, currency, CLng(SysCurrID), False, branchFilter, costFilter, projectFilter, Nothing)
+                Dim chunkMarkers = Await SilaScopedAccountBalance.ReadOtherBalanceMarkersAsync(connectionString, chunk, currency, CLng(SysCurrID), False, branchFilter, costFilter, projectFilter, Nothing)
                 ' This is re-checked after every chunk, so a search or rebind during loading
                 ' abandons the rest.
                 If IsDisposed OrElse Disposing OrElse reportedVersion <> _balanceSearchVersion OrElse Not Object.ReferenceEquals(GridControl1.DataSource, table) Then Exit Sub

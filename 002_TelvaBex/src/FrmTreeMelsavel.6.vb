@@ -68,7 +68,7 @@ Partial Public Class FrmTreeMelsavel
         End If
 
         Dim companyName As String = System.Convert.ToString(
-            SilaReadOnlyDataLoader.GetCachedScalar("TblInfo.Titel", "SELECT Titel FROM TblInfo", 30))
+            VelratoReadOnlyDataLoader.GetCachedScalar("TblInfo.Titel", "SELECT Titel FROM TblInfo", 30))
 
         For Each smsRow In mySMS_List
             smsRow.SMS_CustomMessage = SMS_Sender.BuildMelsavelSmsTemplateMessage(smsRow, smsTemplate, companyName)

@@ -128,7 +128,7 @@ Friend NotInheritable Class FrmTreeRenumberPreview
         Try
             Dim connectionString As String = OBJ.SQLconn.ConnectionString
             If _destinationId > 0 Then
-                Dim result = VelratoTreeRenumberService.PreviewMoveInScope(connectionString, _anchorId, _destinationId, CurrentMoveCost(), CanShowHidden())
+                Dim result = SilaTreeRenumberService.PreviewMoveInScope(connectionString, _anchorId, _destinationId, CurrentMoveCost(), CanShowHidden())
                 ' Setting the text raises EditValueChanged, which clears _plan, so the move plan
                 ' must be stored after this line, not before.
                 NumberEdit.Text = result.RequestedNumber
@@ -138,8 +138,8 @@ Friend NotInheritable Class FrmTreeRenumberPreview
                     "الحساب الرئيسي الجديد: " & result.Destination.Number & " - " & result.Destination.Name
                 _plan = result
             Else
-                _plan = If(_changeAnchor, VelratoTreeRenumberService.PreviewChangeNumber(connectionString, _anchorId, NumberEdit.Text),
-                                       VelratoTreeRenumberService.PreviewChildren(connectionString, _anchorId, NumberEdit.Text))
+                _plan = If(_changeAnchor, SilaTreeRenumberService.PreviewChangeNumber(connectionString, _anchorId, NumberEdit.Text),
+                                       SilaTreeRenumberService.PreviewChildren(connectionString, _anchorId, NumberEdit.Text))
             End If
             ChangesGrid.DataSource = _plan.Changes.ToList()
             CountLabel.Text = If(_plan.Changes.Count = 0, "لا توجد أرقام ستتغير.", "عدد الحسابات التي ستتغير: " & _plan.Changes.Count.ToString("n0"))
@@ -157,7 +157,7 @@ Friend NotInheritable Class FrmTreeRenumberPreview
         ' preview is required.
         ConfirmButton.Enabled = False
         Try
-            _updatedCount = VelratoTreeRenumberService.Apply(OBJ.SQLconn.ConnectionString, _plan, _actor, Date.Now)
+            _updatedCount = SilaTreeRenumberService.Apply(OBJ.SQLconn.ConnectionString, _plan, _actor, Date.Now)
         Catch ex As Exception
             InvalidatePreview(sender, e)
             ShowFailure(ex)

@@ -256,7 +256,7 @@ Partial Public Class FrmTreeStatic
 
         Dim schemaReady As Boolean
         Try
-            schemaReady = VelratoAccountClassService.SchemaReady(ClassConnection())
+            schemaReady = SilaAccountClassService.SchemaReady(ClassConnection())
         Catch
             schemaReady = False
         End Try
@@ -291,7 +291,7 @@ Partial Public Class FrmTreeStatic
         Try
             Cursor = Cursors.WaitCursor
 
-            Dim suggestions = VelratoAccountClassService.Suggest(ClassConnection())
+            Dim suggestions = SilaAccountClassService.Suggest(ClassConnection())
 
             Dim table As New DataTable("AccountClass")
             table.Columns.Add("TreeID", GetType(Long))
@@ -386,7 +386,7 @@ Partial Public Class FrmTreeStatic
                 If Not String.Equals(code, originalCode, StringComparison.Ordinal) Then
                     ' A False result is treated as a missing schema. Rows saved earlier in this
                     ' loop stay saved, the loop stops, and the grid is not reloaded.
-                    If Not VelratoAccountClassService.SaveManual(ClassConnection(), CLng(row("TreeID")), code, MedicalClinicalSql.UserNo()) Then
+                    If Not SilaAccountClassService.SaveManual(ClassConnection(), CLng(row("TreeID")), code, MedicalClinicalSql.UserNo()) Then
                         Throw New InvalidOperationException("قاعدة البيانات تحتاج تحديث البنية لتصنيف الحسابات؛ أعد تسجيل الدخول.")
                     End If
                     saved += 1
@@ -416,7 +416,7 @@ Partial Public Class FrmTreeStatic
         Try
             Cursor = Cursors.WaitCursor
 
-            Dim result As VelratoAccountClassApplyResult = VelratoAccountClassService.ApplyAuto(ClassConnection(),
+            Dim result As VelratoAccountClassApplyResult = SilaAccountClassService.ApplyAuto(ClassConnection(),
                                                                                           False, MedicalClinicalSql.UserNo())
             ' A missing schema is raised as an error, so the audit entry and the reload are
             ' skipped.

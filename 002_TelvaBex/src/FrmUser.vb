@@ -706,8 +706,8 @@ Public Class FrmUser
 
         ' The Delete button reuses the KeyDown clear path. MarkDeleteButtonClick flags the sender,
         ' and the Click handler consumes that flag and exits instead of opening the search.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             GroupNo_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -751,15 +751,15 @@ Public Class FrmUser
     End Sub
 
     Private Sub GroupNo_Click(sender As Object, e As EventArgs) Handles GroupName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If GroupName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then Exit Sub
         GroupNo_ButtonClick(Nothing, Nothing)
     End Sub
 
     Private Sub KhazenaName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles KhazenaName.ButtonClick
 
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             KhazenaName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -796,15 +796,15 @@ Public Class FrmUser
     End Sub
 
     Private Sub KhazenaName_Click(sender As Object, e As EventArgs) Handles KhazenaName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If KhazenaName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then Exit Sub
         KhazenaName_ButtonClick(Nothing, Nothing)
     End Sub
 
     Private Sub CardKhazenaName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles CardKhazenaName.ButtonClick
 
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             CardKhazenaName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -839,15 +839,15 @@ Public Class FrmUser
     End Sub
 
     Private Sub CardKhazenaName_Click(sender As Object, e As EventArgs) Handles CardKhazenaName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If CardKhazenaName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then Exit Sub
         CardKhazenaName_ButtonClick(Nothing, Nothing)
     End Sub
 
     Private Sub StoreName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles StoreName.ButtonClick
 
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             StoreName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -878,15 +878,15 @@ Public Class FrmUser
     End Sub
 
     Private Sub StoreName_Click(sender As Object, e As EventArgs) Handles StoreName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If StoreName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then Exit Sub
         StoreName_ButtonClick(Nothing, Nothing)
     End Sub
 
     Private Sub TreeCostName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles TreeCostName.ButtonClick
 
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeCostName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -922,7 +922,7 @@ Public Class FrmUser
     End Sub
 
     Private Sub TreeCostName_Click(sender As Object, e As EventArgs) Handles TreeCostName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If TreeCostName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then Exit Sub
         TreeCostName_ButtonClick(Nothing, Nothing)
     End Sub
@@ -933,7 +933,7 @@ Public Class FrmUser
         ' A transient failure is retried on the next card, never disables branches.
         If _branchSchemaReady Then Return True
         Try
-            If SilaBranchService.SchemaReady(SilaFinancialStatementsSchemaService.ResolveConnectionString("")) Then _branchSchemaReady = True
+            If VelratoBranchService.SchemaReady(VelratoFinancialStatementsSchemaService.ResolveConnectionString("")) Then _branchSchemaReady = True
         Catch
         End Try
         Return _branchSchemaReady
@@ -944,7 +944,7 @@ Public Class FrmUser
         Dim shown As Boolean
         Try
             ' Any exception from the settings or the schema check hides the branch UI.
-            shown = SilaBranchSettings.IsEnabled() AndAlso BranchSchemaReadyOnce()
+            shown = VelratoBranchSettings.IsEnabled() AndAlso BranchSchemaReadyOnce()
         Catch
             shown = False
         End Try
@@ -1023,8 +1023,8 @@ Public Class FrmUser
 
     Private Sub BranchName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles BranchName.ButtonClick
 
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             BranchName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -1052,7 +1052,7 @@ Public Class FrmUser
     End Sub
 
     Private Sub BranchName_Click(sender As Object, e As EventArgs) Handles BranchName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         BranchName_ButtonClick(Nothing, Nothing)
     End Sub
 
@@ -1071,7 +1071,7 @@ Public Class FrmUser
 #Region "Hospital user fields"
     Private Function HospitalUserFieldsAvailable() As Boolean
         ' Medical group and doctor schema.
-        If Not SilaModuleAccessService.ScopeAvailable("Hospital") Then Return False
+        If Not VelratoModuleAccessService.ScopeAvailable("Hospital") Then Return False
         ' settings entry.
         Return SilaPermissionEvaluator.Evaluate("settings.security.access", False).ExecuteAllowed
     End Function
@@ -1110,8 +1110,8 @@ Public Class FrmUser
         ' access.
         If _userMedicalLoading OrElse Not HospitalUserFieldsAvailable() Then Exit Sub
 
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             DocName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -1144,7 +1144,7 @@ Public Class FrmUser
 
     Private Sub DocName_Click(sender As Object, e As EventArgs) Handles DocName.Click
         If _userMedicalLoading OrElse Not HospitalUserFieldsAvailable() Then Exit Sub
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If DocName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then Exit Sub
         DocName_ButtonClick(Nothing, Nothing)
     End Sub
@@ -1299,8 +1299,8 @@ Public Class FrmUser
            NativeUserStamp.UserNo <> userNumber OrElse CLng(TelvaBexModule.OBJ.ToDec(UserNo.Text, Nothing)) <> userNumber OrElse
            Not String.Equals(source, TelvaBexModule.OBJ.SQLconn.ConnectionString, StringComparison.Ordinal) OrElse
            NativeUserStamp.SourceBinding <> NativeCompanyStamp.SourceBinding OrElse NativeUserStamp.CompanyInstance <> NativeCompanyStamp.CompanyInstance OrElse
-           actor <> SilaWorkspaceAuthorizationService.CurrentUserNumber() OrElse
-           Not String.Equals(permissionIdentity, SilaWorkspaceAuthorizationService.CurrentPermissionIdentity(), StringComparison.Ordinal) Then Return False
+           actor <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() OrElse
+           Not String.Equals(permissionIdentity, VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity(), StringComparison.Ordinal) Then Return False
         Using connection As New SqlClient.SqlConnection(source)
             connection.Open()
             ' The committed source binding is read in a serializable transaction on a fresh
@@ -1334,8 +1334,8 @@ Public Class FrmUser
         Dim userNumber As Long = CLng(TelvaBexModule.OBJ.ToDec(UserNo.Text, Nothing))
         Dim source As String = TelvaBexModule.OBJ.SQLconn.ConnectionString
         If NativeCompanyStamp Is Nothing OrElse NativeUserStamp Is Nothing OrElse userNumber <= 0 Then Return
-        Dim expectedActor As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
-        Dim permissionIdentity As String = SilaWorkspaceAuthorizationService.CurrentPermissionIdentity()
+        Dim expectedActor As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim permissionIdentity As String = VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity()
         Try
             If Not UserServiceFrame(source, userNumber, expectedActor, permissionIdentity) Then Return
             Dim webRepository As New SilaWebRepository(source, expectedActor)

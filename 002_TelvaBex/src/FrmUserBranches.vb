@@ -18,19 +18,19 @@ Public Class FrmUserBranches
     End Sub
 
     Private Shared Function Cs() As String
-        Return SilaFinancialStatementsSchemaService.ResolveConnectionString("")
+        Return VelratoFinancialStatementsSchemaService.ResolveConnectionString("")
     End Function
 
     Private Sub UserBranchesShown(sender As Object, e As EventArgs) Handles Me.Shown
         Try
             Using SaveStatus.BeginLoading()
-                If Not SilaBranchService.SchemaReady(Cs()) Then
+                If Not VelratoBranchService.SchemaReady(Cs()) Then
                     Throw New InvalidOperationException("يلزم تطبيق تحديث قاعدة الشركة لإتاحة الفروع.")
                 End If
                 If targetUserNo <= 0 Then
                     Throw New InvalidOperationException("احفظ المستخدم أولًا ثم حدّد فروعه.")
                 End If
-                table = SilaBranchService.ReadUserBranches(Cs(), targetUserNo)
+                table = VelratoBranchService.ReadUserBranches(Cs(), targetUserNo)
                 For Each row As DataRow In table.Rows
                     ' ذو الفرع الأصلي دائمًا يعمل فيه: مؤشَّر ولا يُعطَّل
                     If Convert.ToInt64(row("BranchID"), CultureInfo.InvariantCulture) = homeBranchId Then
@@ -109,12 +109,12 @@ Public Class FrmUserBranches
             ' The operation starts only right before the service call. If a failure happens
             ' earlier, saveStep is still Nothing when the handlers below receive it.
             saveStep = SaveStatus.BeginOperation()
-            Dim changes As Integer = SilaBranchService.SaveUserBranches(Cs(), targetUserNo, allowedIDs,
+            Dim changes As Integer = VelratoBranchService.SaveUserBranches(Cs(), targetUserNo, allowedIDs,
                                                                         MedicalClinicalSql.UserNo())
             SaveStatus.ReportSaved(
                 saveStep,
                 If(changes = 0, "لا تغيير في الفروع المسموحة", "تم الحفظ"))
-            SilaBranchScope.Invalidate()
+            VelratoBranchScope.Invalidate()
             TelvaBexModule.SetUserHistory(0, targetUserNo, "الفروع المسموحة",
                                             "تعديل الفروع المسموحة للمستخدم [ " & targetUserNo &
                                             " ] (" & allowedIDs.Count & " فرع) عند الساعة: " & Now & " ")
@@ -123,7 +123,7 @@ Public Class FrmUserBranches
             ' OK is returned even when nothing changed, as long as the save call came back.
             DialogResult = DialogResult.OK
             Close()
-        Catch ex As SilaUserBranchSaveOutcomeUnknownException
+        Catch ex As VelratoUserBranchSaveOutcomeUnknownException
             ' Once the outcome of a save is unknown, this flag blocks every later save in this
             ' window. The user has to reopen the window and check the stored state before trying
             ' again.
@@ -139,7 +139,7 @@ Public Class FrmUserBranches
                 MessageBoxIcon.Exclamation,
                 "")
         Catch ex As Exception
-            StatusLabel.Text = SilaFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmSilaErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                 ex,

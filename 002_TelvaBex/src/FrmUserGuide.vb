@@ -51,7 +51,7 @@ Public Class FrmUserGuide
 
     Private Sub FrmUserGuide_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' The "all topics" toggle is offered only to administrators.
-        BtnAll.Visible = VelratoGuideRuntime.IsAdministrator()
+        BtnAll.Visible = SilaGuideRuntime.IsAdministrator()
         Reload()
         _loaded = True
         ApplyPending()
@@ -67,7 +67,7 @@ Public Class FrmUserGuide
     Private Sub Reload()
         _all = VelratoGuideCatalog.Load(Nothing)
         ' _showAll widens the audience for administrators.
-        _visible = VelratoGuideCatalog.Visible(_all, VelratoGuideRuntime.CurrentAudience(_showAll))
+        _visible = VelratoGuideCatalog.Visible(_all, SilaGuideRuntime.CurrentAudience(_showAll))
         BuildTree(SearchBox.Text)
     End Sub
 
@@ -171,7 +171,7 @@ Public Class FrmUserGuide
 
         ' Offer to run the on-screen tour of this topic: of the screen the user came
         ' from when it documents it, otherwise of the topic's own screen.
-        Dim currentContext = VelratoGuideRuntime.IdentityFor(SourceContext)
+        Dim currentContext = SilaGuideRuntime.IdentityFor(SourceContext)
         Dim tour As SilaGuideTourDef = Nothing
         tour = VelratoGuideTourCatalog.FindForContext(topic.Id, SourceContext)
         ' The topic's own tour is the fallback only when the user did not come from one of the
@@ -197,7 +197,7 @@ Public Class FrmUserGuide
         ' neither text nor a tour.
         If String.IsNullOrWhiteSpace(markdown) Then markdown = "# " & topic.Title & vbLf & vbLf & "هذا الموضوع غير متاح الآن."
 
-        NavigateHtml(VelratoGuideMarkdown.ToHtml(markdown, baseDirectory, topic.Title, BackCss(), ForeCss(), AccentCss()), topic.Id)
+        NavigateHtml(SilaGuideMarkdown.ToHtml(markdown, baseDirectory, topic.Title, BackCss(), ForeCss(), AccentCss()), topic.Id)
         BtnOpen.Enabled = OpenableBar(topic) <> String.Empty
         StatusLabel.Text = VelratoGuideCatalog.AppCaption(topic.App) & "  ›  " & topic.Title
     End Sub
@@ -213,7 +213,7 @@ Public Class FrmUserGuide
         For Each topic In _visible.Where(Function(t) String.Equals(t.App, appKey, StringComparison.OrdinalIgnoreCase))
             lines.AppendLine("- [" & topic.Title & "](topic:" & topic.Id & ")")
         Next
-        NavigateHtml(VelratoGuideMarkdown.ToHtml(lines.ToString(), String.Empty, VelratoGuideCatalog.AppCaption(appKey), BackCss(), ForeCss(), AccentCss()), "app-" & appKey)
+        NavigateHtml(SilaGuideMarkdown.ToHtml(lines.ToString(), String.Empty, VelratoGuideCatalog.AppCaption(appKey), BackCss(), ForeCss(), AccentCss()), "app-" & appKey)
         BtnOpen.Enabled = False
         _tourId = String.Empty
         BtnTour.Enabled = False
@@ -229,7 +229,7 @@ Public Class FrmUserGuide
         welcome.AppendLine("- اختر تطبيقك من القائمة على اليمين ثم الموضوع.")
         welcome.AppendLine("- أو اكتب كلمة في خانة البحث، مثل «فاتورة» أو «إيصال».")
         welcome.AppendLine("- من أي شاشة اضغط **Ctrl+F1** أو علامة «؟» لتصل إلى موضوعها مباشرة.")
-        NavigateHtml(VelratoGuideMarkdown.ToHtml(welcome.ToString(), String.Empty, "دليل المستخدم", BackCss(), ForeCss(), AccentCss()), "welcome")
+        NavigateHtml(SilaGuideMarkdown.ToHtml(welcome.ToString(), String.Empty, "دليل المستخدم", BackCss(), ForeCss(), AccentCss()), "welcome")
         BtnOpen.Enabled = False
         _tourId = String.Empty
         BtnTour.Enabled = False

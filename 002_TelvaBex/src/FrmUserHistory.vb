@@ -165,7 +165,7 @@ Public Class FrmUserHistory
         SilaGridPrint.PrepareRightToLeft(link)
         ColumnPlan().PreparePrint(link)
         link.RightToLeftLayout = True
-        SilaReportFrame.Apply(link, BuildPrintFrame(company))
+        VelratoReportFrame.Apply(link, BuildPrintFrame(company))
         PS.ExportOptions.PrintPreview.DefaultFileName = "تقرير حركة المستخدمين"
         Return link
     End Function
@@ -396,7 +396,7 @@ Public Class FrmUserHistory
                 hasLink = SilaClassifiedStatementRows.UserHistoryHasReliableDocumentLink("s")
                 q = "SELECT ISNULL(s.DocumentType,0) AS DocumentType, a.DocumentType AS SheetID, a.IDNumber, CASE WHEN " & hasLink & " THEN a.DocumentID ELSE 0 END AS DocumentID, a.HarakaType, a.EventDate, a.EventTime, a.DayName, CASE WHEN " & hasLink & " THEN ISNULL(a.HarakaWasf,N'') ELSE N'' END AS HarakaWasf, a.UserNo, a.ComputerName, a.VerNumber, (SELECT UserName FROM TblUser WHERE UserNo=a.UserNo) AS UserName, ISNULL(s.SheetName,N'') AS DocumentTypeName FROM TblUserHitory a LEFT JOIN TblSheet s ON s.SheetID=a.DocumentType WHERE a.IDNumber=a.IDNumber " & where & SilaClassifiedStatementRows.RestrictedUserHistoryCondition("a", "s") & " ORDER BY a.IDNumber DESC"
             End If
-            dt = Await SilaReadOnlyDataLoader.ExecuteDataTableAsync(q, 30, ct)
+            dt = Await VelratoReadOnlyDataLoader.ExecuteDataTableAsync(q, 30, ct)
             ' Results are bound only if this is still the latest request, it was not cancelled (by
             ' New, a later search or closing) and the form still exists.
             If ct.IsCancellationRequested OrElse requestVersion <> _fillGridRequestVersion OrElse IsDisposed Then Exit Sub

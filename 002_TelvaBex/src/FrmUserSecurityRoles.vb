@@ -91,7 +91,7 @@ Public Class FrmUserSecurityRoles
         ' Closes on a bare Escape only, and only when SilaEscClose.ShouldClose allows it.
         ' KeyPreview lets the form see the key before the focused control.
         If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso _
-                SilaEscClose.ShouldClose(Me) Then
+                VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Me.Close()
         End If
@@ -275,7 +275,7 @@ Public Class FrmUserSecurityRoles
         ' Keys the guard reports as newly denied, judged by comparing the loaded effects with the
         ' values about to be saved. If the classification engine cannot engage, each such key is
         ' put back to its loaded effect before saving.
-        Dim deniedDocumentKeys = SilaDocumentSecrecyGuard.UserNewlyDeniedKeys(LoadedEffects, values)
+        Dim deniedDocumentKeys = VelratoDocumentSecrecyGuard.UserNewlyDeniedKeys(LoadedEffects, values)
         If deniedDocumentKeys.Count > 0 Then
             Dim classificationError = SilaDocumentClassificationEngine.TryEngage(
                 OBJ.SQLconn.ConnectionString)
@@ -297,7 +297,7 @@ Public Class FrmUserSecurityRoles
                         End If
                     Next
                 Next
-                secrecyNotice = SilaDocumentSecrecyGuard.Notice(classificationError)
+                secrecyNotice = VelratoDocumentSecrecyGuard.Notice(classificationError)
             End If
         End If
 

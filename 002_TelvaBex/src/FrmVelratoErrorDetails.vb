@@ -189,7 +189,7 @@ Partial Public Class FrmVelratoErrorDetails
         ' captured and no error dialog follows.
         Dim loanSentence As String = VelratoDocumentNumbering.LoanSentenceIn(failure, diagnostic)
         If loanSentence <> "" Then
-            If Not VelratoHeadlessCompanyHost.IsHeadless Then
+            If Not SilaHeadlessCompanyHost.IsHeadless Then
                 Dim ownerControl As Control = TryCast(owner, Control)
                 If ownerControl Is Nothing OrElse Not ownerControl.IsDisposed Then
                     ' Marshal only when the handle exists and the caller is off the owner's
@@ -216,7 +216,7 @@ Partial Public Class FrmVelratoErrorDetails
         ' already exists.
         message = WithApplicationReason(message, failure, diagnostic)
         message = WithPlainReasonAndReference(message, failure, capturedRecord.Reference, capturedSeverity)
-        If VelratoHeadlessCompanyHost.IsHeadless Then
+        If SilaHeadlessCompanyHost.IsHeadless Then
             Return
         End If
 

@@ -228,8 +228,8 @@ Partial Public Class FrmVelratoReligiousLibrary
         Dim health = _runtime.PackageHealth
         ' Each combo gets its own Build result, so SelectedCode must be paired with the list that
         ' filled that same combo.
-        Dim companySelection = VelratoReligiousCitySelection.Build(cities, False, health)
-        Dim deviceSelection = VelratoReligiousCitySelection.Build(cities, False, health)
+        Dim companySelection = SilaReligiousCitySelection.Build(cities, False, health)
+        Dim deviceSelection = SilaReligiousCitySelection.Build(cities, False, health)
         _companyCityItems.Clear()
         _companyCityItems.AddRange(companySelection.Items)
         _deviceCityItems.Clear()
@@ -297,7 +297,7 @@ Partial Public Class FrmVelratoReligiousLibrary
         Try
             ' Control values are captured before validation and saving. ValidatePendingCity may
             ' move focus, and the save may raise events.
-            Dim deviceCityCode As String = VelratoReligiousCitySelection.SelectedCode(_deviceCityItems, cmbDeviceCity.SelectedIndex)
+            Dim deviceCityCode As String = SilaReligiousCitySelection.SelectedCode(_deviceCityItems, cmbDeviceCity.SelectedIndex)
             Dim mutePrayer As Boolean = chkMutePrayer.Checked
             Dim muteContent As Boolean = chkMuteContent.Checked
             Dim muteOccasion As Boolean = chkMuteOccasion.Checked
@@ -357,7 +357,7 @@ Partial Public Class FrmVelratoReligiousLibrary
         ' it in place. Every current caller passes False, so an unknown code leaves nothing
         ' selected.
         combo.SelectedIndex = If(includeCompanyDefault AndAlso items.Count > 0, 0, -1)
-        Dim index As Integer = VelratoReligiousCitySelection.FindIndex(items, cityCode)
+        Dim index As Integer = SilaReligiousCitySelection.FindIndex(items, cityCode)
         If index >= 0 Then combo.SelectedIndex = index
     End Sub
 
@@ -403,8 +403,8 @@ Partial Public Class FrmVelratoReligiousLibrary
         If Not CanUpdateInterface() OrElse _runtime Is Nothing Then Return
         ' The visible, possibly unsaved selections are captured before rebinding, so a package
         ' reload keeps them when the new catalog still holds those codes.
-        Dim visibleCompanyCityCode As String = VelratoReligiousCitySelection.SelectedCode(_companyCityItems, cmbCompanyCity.SelectedIndex)
-        Dim visibleDeviceCityCode As String = VelratoReligiousCitySelection.SelectedCode(_deviceCityItems, cmbDeviceCity.SelectedIndex)
+        Dim visibleCompanyCityCode As String = SilaReligiousCitySelection.SelectedCode(_companyCityItems, cmbCompanyCity.SelectedIndex)
+        Dim visibleDeviceCityCode As String = SilaReligiousCitySelection.SelectedCode(_deviceCityItems, cmbDeviceCity.SelectedIndex)
         LoadLibrary()
         BindCityCatalog(visibleCompanyCityCode, visibleDeviceCityCode)
         UpdatePackageStatus()

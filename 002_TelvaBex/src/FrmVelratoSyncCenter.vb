@@ -32,12 +32,12 @@ Partial Public Class FrmVelratoSyncCenter
             Catch
                 userNumber = -1
             End Try
-            Dim outcome = Await VelratoOfflineDeskSync.ImportAsync(connectionString, path, userNumber)
+            Dim outcome = Await SilaOfflineDeskSync.ImportAsync(connectionString, path, userNumber)
             line = outcome.Line
         Catch
             ' Any failure, including one raised by the import itself, ends with the same
             ' import_failed line.
-            line = VelratoOfflineDeskSync.ImportReason("import_failed")
+            line = SilaOfflineDeskSync.ImportReason("import_failed")
         End Try
 
         ' Cleared before the disposed check, so a closed form never leaves the flag set.
@@ -79,7 +79,7 @@ Partial Public Class FrmVelratoSyncCenter
         End If
 
         Dim deviceKey = CType(row("DeviceKey"), Guid)
-        Await RunAction(Sub() VelratoOfflineDeskSync.PharmacySetDevice(deviceKey, stopIt),
+        Await RunAction(Sub() SilaOfflineDeskSync.PharmacySetDevice(deviceKey, stopIt),
                         If(stopIt, "أُوقف الجهاز " & codeText & ".", "استؤنف الجهاز " & codeText & "."))
     End Function
 
@@ -115,7 +115,7 @@ Partial Public Class FrmVelratoSyncCenter
         UpdateApproveRail(True)
         'The documents are approved in the order of their date; when that
         'order cannot be read, the awaiting order stands.
-        Dim ordered = VelratoWebSyncCenterService.OrderAwaitingRows(
+        Dim ordered = SilaWebSyncCenterService.OrderAwaitingRows(
             targets.Where(Function(r) RowId(r) <> Guid.Empty))
         ' Date ordering needs the live service, a connection and at least two documents. Otherwise
         ' the awaiting order is used as it stands.
@@ -126,7 +126,7 @@ Partial Public Class FrmVelratoSyncCenter
                 Dim ids = ordered.Select(Function(r) RowId(r)).ToList()
                 'Runs off the screen thread.
                 Dim order = Await Task.Run(Function()
-                                               Return VelratoWebSyncCenterService.OrderForApproval(service, ids)
+                                               Return SilaWebSyncCenterService.OrderForApproval(service, ids)
                                            End Function)
 
                 Dim positions As New Dictionary(Of Guid, DataRow)
@@ -156,13 +156,13 @@ Partial Public Class FrmVelratoSyncCenter
                 StatusLabel.Text = "اعتماد " & (position + 1).ToString() & " من " & ordered.Count.ToString() & "..."
 
                 'Each approval runs off the screen thread.
-                Dim outcome As VelratoWebRequests.VelratoWebBatchApproveResult = Await Task.Run(Function()
+                Dim outcome As VelratoWebRequests.SilaWebBatchApproveResult = Await Task.Run(Function()
                                                                                               If TestApproveRequest IsNot Nothing Then
-                                                                                                  Dim result As New VelratoWebRequests.VelratoWebBatchApproveResult()
+                                                                                                  Dim result As New VelratoWebRequests.SilaWebBatchApproveResult()
                                                                                                   result.Approved = TestApproveRequest(documentId)
                                                                                                   Return result
                                                                                               End If
-                                                                                              Return VelratoOfflineDeskSync.RequestApproveDocument(
+                                                                                              Return SilaOfflineDeskSync.RequestApproveDocument(
                                                                                                   connectionString, documentId, userNumber)
                                                                                           End Function)
                 ' Returning here still runs the Finally, so the batch flag is cleared even when
@@ -179,7 +179,7 @@ Partial Public Class FrmVelratoSyncCenter
                     ' code text is used only when the note is empty.
                     Dim reason As String = If(outcome Is Nothing, "", outcome.Note)
                     If reason = "" Then
-                        reason = VelratoWebSyncCenterService.BatchRefusalText(If(outcome Is Nothing, "", outcome.Code))
+                        reason = SilaWebSyncCenterService.BatchRefusalText(If(outcome Is Nothing, "", outcome.Code))
                     End If
                     _batchReasons(documentId) = reason
                 End If

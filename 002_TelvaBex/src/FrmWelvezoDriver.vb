@@ -233,7 +233,7 @@ Public Class FrmWelvezoDriver
         SilaGridPrint.PrepareRightToLeft(PrintableComponentLink1)
         PrintableComponentLink1.RightToLeftLayout = True
 
-        SilaReportFrame.Apply(PrintableComponentLink1, BuildPrintFrame())
+        VelratoReportFrame.Apply(PrintableComponentLink1, BuildPrintFrame())
 
         PrintingSystem1.ExportOptions.PrintPreview.DefaultFileName = "السائقين"
         FrmReport.docViewer.DocumentSource = PrintableComponentLink1
@@ -334,11 +334,11 @@ Public Class FrmWelvezoDriver
     End Sub
 
     Private Sub TreeName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles WelvezoDriverTreeName.ButtonClick
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
             ' Marks the click so the Click event that follows is swallowed in TreeName_Click. The
             ' delete button then goes through the Delete-key path and clears both fields without
             ' opening the picker.
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             TreeName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -376,7 +376,7 @@ Public Class FrmWelvezoDriver
     End Sub
 
     Private Sub TreeName_Click(sender As Object, e As EventArgs) Handles WelvezoDriverTreeName.Click
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
             Exit Sub
         End If
 

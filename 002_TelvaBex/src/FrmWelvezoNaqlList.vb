@@ -173,7 +173,7 @@ Public Class FrmWelvezoNaqlList
             PrintableComponentLink.Component = GridControl1
             SilaGridPrint.PrepareRightToLeft(PrintableComponentLink)
             PrintableComponentLink.RightToLeftLayout = True
-            SilaReportFrame.Apply(PrintableComponentLink, BuildPrintFrame())
+            VelratoReportFrame.Apply(PrintableComponentLink, BuildPrintFrame())
 
             PrintSystem.ExportOptions.PrintPreview.DefaultFileName = "أسماء قوائم النقل"
             ' The viewer is given the link before CreateDocument, and it is refreshed again once
@@ -440,8 +440,8 @@ Public Class FrmWelvezoNaqlList
     Private Sub WelvezoNaqlCity_ButtonClick(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles WelvezoNaqlCityName.ButtonClick
         ' The combo's delete button goes down the Delete-key path. The click is marked so the
         ' Click event that follows does not reopen the picker.
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             WelvezoNaqlCity_KeyDown(sender, New System.Windows.Forms.KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -481,7 +481,7 @@ Public Class FrmWelvezoNaqlList
     Private Sub WelvezoNaqlCity_Click(sender As Object, e As EventArgs) Handles WelvezoNaqlCityName.Click
         ' This consumes the mark set by a delete-button press, so the same click does not also
         ' open the search.
-        If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If WelvezoNaqlCityName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then WelvezoNaqlCity_ButtonClick(Nothing, Nothing)
 
     End Sub

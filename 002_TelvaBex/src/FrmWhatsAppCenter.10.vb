@@ -295,7 +295,7 @@ Partial Public Class FrmWhatsAppCenter
     End Sub
 
     Private Function VerifyAdministrator() As Boolean
-        Dim currentUser = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim currentUser = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         ' RecheckDailyAccess compares against the previous _authenticatedUserNumber, which is only
         ' updated on the next line, so a user switch fails this call; False keeps its own message
         ' from appearing alongside the one below.
@@ -309,11 +309,11 @@ Partial Public Class FrmWhatsAppCenter
     End Function
 
     Private Function RecheckDailyAccess(Optional showMessage As Boolean = True) As Boolean
-        Dim currentUser = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim currentUser = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         Dim access = SilaWhatsAppCenterPresenter.EvaluateAccess(
             currentUser,
             GlobalVariables.FormAccess("الواتساب", False),
-            SilaWhatsAppAccessPolicy.HasCurrentBarPermission(currentUser))
+            VelratoWhatsAppAccessPolicy.HasCurrentBarPermission(currentUser))
         ' Access needs both the policy decision and the same user that authenticated the form.
         If access.Allowed AndAlso currentUser = _authenticatedUserNumber Then
             Return True

@@ -168,7 +168,7 @@ Partial Public Class FrmWhatsAppCenter
         If ReferenceEquals(sender, OutboxEventsView) AndAlso
            String.Equals(fieldName, "NextStatus", StringComparison.Ordinal) AndAlso
            TypeOf e.Value Is VelratoWhatsAppJobStatus Then
-            e.DisplayText = VelratoWhatsAppCenterPresenter.JobStatusText(CType(e.Value, VelratoWhatsAppJobStatus))
+            e.DisplayText = SilaWhatsAppCenterPresenter.JobStatusText(CType(e.Value, VelratoWhatsAppJobStatus))
             Return
         End If
 
@@ -506,7 +506,7 @@ Partial Public Class FrmWhatsAppCenter
         Dim userNumber As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         Dim allowed = _runtime IsNot Nothing AndAlso
                       userNumber = _authenticatedUserNumber AndAlso
-                      VelratoWorkspaceEffectiveAccessPolicy.IsAdministrator(userNumber) AndAlso
+                      SilaWorkspaceEffectiveAccessPolicy.IsAdministrator(userNumber) AndAlso
                       GlobalVariables.FormAccess("الواتساب", False) AndAlso
                       VelratoWhatsAppAccessPolicy.HasCurrentBarPermission(userNumber)
         If Not allowed AndAlso showMessage Then
@@ -583,7 +583,7 @@ Partial Public Class FrmWhatsAppCenter
     ''' </summary>
     Private Sub ApplySessionAvailability(state As SilaWhatsAppCenterDeviceState)
         _lastDeviceState = state
-        Dim admin = _runtime IsNot Nothing AndAlso VelratoWorkspaceEffectiveAccessPolicy.IsAdministrator(_authenticatedUserNumber)
+        Dim admin = _runtime IsNot Nothing AndAlso SilaWorkspaceEffectiveAccessPolicy.IsAdministrator(_authenticatedUserNumber)
         Dim lacksSession = state Is Nothing OrElse Not state.Exists
         Dim hasSession = HasSessionId(state)
         ' The pending deletion is read only for administrators. A read failure counts as none

@@ -191,7 +191,7 @@ Partial Public Class FrmWhatsAppCenter
                     Throw New InvalidOperationException("WA_ACCOUNT_REQUIRED")
                 End If
                 Dim requestId = _individualPreviewCycle.ResolveRequestId(preview)
-                Dim source = VelratoWhatsAppCenterPresenter.ResolveIndividualSource(_individualPreparedSourceKind, _individualPreparedSourceId, accountIdValue)
+                Dim source = SilaWhatsAppCenterPresenter.ResolveIndividualSource(_individualPreparedSourceKind, _individualPreparedSourceId, accountIdValue)
                 Dim job = _runtime.Enqueue(requestId, preview.RecipientE164, preview.MessageText, source.SourceKind, source.SourceId, Nothing, Nothing, _individualAttachmentSnapshot, accountIdValue)
                 _individualPreviewCycle.Complete(preview)
                 _individualPreview = Nothing

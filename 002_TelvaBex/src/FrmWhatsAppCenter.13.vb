@@ -118,17 +118,17 @@ Partial Public Class FrmWhatsAppCenter
             If status.Status = SilaWhatsAppSessionStatus.Connected Then
                 RefreshConnectionStatus()
                 ' This runs on every Connected tick, so EnsureStarted is called repeatedly.
-                Dim workerStart = SilaWhatsAppApplicationWorkerHost.EnsureStarted()
+                Dim workerStart = VelratoWhatsAppApplicationWorkerHost.EnsureStarted()
                 If Not workerStart.IsRunning Then SetStatus(workerStart.UserMessageArabic)
             End If
         Catch _e As OperationCanceledException
             QrStatusTimer.Enabled = False
-        Catch refused As SilaWhatsAppSeatRefusedException
+        Catch refused As VelratoWhatsAppSeatRefusedException
             RecordCenterFailure(refused, "WA_RESOURCE_SEAT_REQUIRED")
             QrStatusTimer.Enabled = False
             ShowQrPayload(Nothing)
             RefreshConnectionStatus()
-            LblQrState.Text = SilaWhatsAppFailureDiagnostics.SeatRefusalUserMessage(refused.DenialCode)
+            LblQrState.Text = VelratoWhatsAppFailureDiagnostics.SeatRefusalUserMessage(refused.DenialCode)
             SetStatus(LblQrState.Text)
         Catch ex As Exception
             RecordCenterFailure(ex, "WA_QR_STATUS_REFRESH_FAILED")

@@ -18,7 +18,7 @@ Partial Public Class FrmWhatsAppCenter
         Try
             ' Only ArgumentException is treated as a bad number. Any other exception from
             ' Normalize propagates.
-            normalizedPhone = SilaWhatsAppE164.Normalize(TxtPhone.Text)
+            normalizedPhone = VelratoWhatsAppE164.Normalize(TxtPhone.Text)
         Catch ex As ArgumentException
             SetStatus("أدخل رقم هاتف واتساب صحيحًا، مثل 0912345678 أو الرقم الدولي.")
             TxtPhone.Focus()
@@ -59,7 +59,7 @@ Partial Public Class FrmWhatsAppCenter
                 SetStatus("الجلسة متصلة وجاهزة للإرسال.")
                 ' A worker that fails to start is only reported, not thrown. The session still
                 ' counts as created and the inputs are cleared.
-                Dim serviceStart = SilaWhatsAppApplicationWorkerHost.EnsureStarted()
+                Dim serviceStart = VelratoWhatsAppApplicationWorkerHost.EnsureStarted()
                 If Not serviceStart.IsRunning Then
                     SetStatus(serviceStart.UserMessageArabic)
                 End If

@@ -39,7 +39,7 @@ Partial Public Class FrmWhatsAppCenter
         ' Visibility is applied here, before Shown, so administrator-only controls are already
         ' hidden at first paint. CheckOpeningAccess reads the user number again when the form
         ' is shown.
-        _authenticatedUserNumber = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        _authenticatedUserNumber = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         ApplyAdministratorCommandVisibility()
     End Sub
 
@@ -48,7 +48,7 @@ Partial Public Class FrmWhatsAppCenter
         ' touching the runtime.
         If Not CheckOpeningAccess() Then Return
 
-        Dim runtimeResult As SilaWhatsAppRuntimeCreateResult = SilaWhatsAppRuntimeComposition.TryCreate(Nothing, Nothing)
+        Dim runtimeResult As SilaWhatsAppRuntimeCreateResult = VelratoWhatsAppRuntimeComposition.TryCreate(Nothing, Nothing)
         If Not runtimeResult.Succeeded Then
             ShowSafeError(runtimeResult.UserMessageArabic, runtimeResult.DiagnosticCode)
             Close()
@@ -78,7 +78,7 @@ Partial Public Class FrmWhatsAppCenter
 
         ' A worker that fails to start does not close the form. Only the status line reports
         ' it.
-        Dim workerStartResult As SilaWhatsAppApplicationWorkerStartResult = SilaWhatsAppApplicationWorkerHost.EnsureStarted()
+        Dim workerStartResult As SilaWhatsAppApplicationWorkerStartResult = VelratoWhatsAppApplicationWorkerHost.EnsureStarted()
         If Not workerStartResult.IsRunning Then
             SetStatus(workerStartResult.UserMessageArabic)
         End If
@@ -102,17 +102,17 @@ Partial Public Class FrmWhatsAppCenter
             Return
         End If
 
-        If SilaEscClose.ShouldClose(Me) Then
+        If VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Me.Close()
         End If
     End Sub
 
     Private Function CheckOpeningAccess() As Boolean
-        _authenticatedUserNumber = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        _authenticatedUserNumber = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         ApplyAdministratorCommandVisibility()
         Dim hasLegacyBarAccess As Boolean = GlobalVariables.FormAccess("الواتساب", False)
-        Dim hasCurrentBarPermission As Boolean = SilaWhatsAppAccessPolicy.HasCurrentBarPermission(_authenticatedUserNumber)
+        Dim hasCurrentBarPermission As Boolean = VelratoWhatsAppAccessPolicy.HasCurrentBarPermission(_authenticatedUserNumber)
         Dim accessResult As VelratoWhatsAppCenterAccessResult =
             SilaWhatsAppCenterPresenter.EvaluateAccess(_authenticatedUserNumber, hasLegacyBarAccess, hasCurrentBarPermission)
         If accessResult.Allowed Then Return True
@@ -601,8 +601,8 @@ Partial Public Class FrmWhatsAppCenter
         Dim preferredAccountId As Long = _bulkSelectedAccountId
         Dim hasMoreRecipients As Boolean = True
         While hasMoreRecipients
-            Dim recipientResult As SilaWhatsAppRecipientEditResult
-            Using dialog As New FrmWhatsAppRecipientEditor(New SilaWhatsAppRecipientEditModel())
+            Dim recipientResult As VelratoWhatsAppRecipientEditResult
+            Using dialog As New FrmWhatsAppRecipientEditor(New VelratoWhatsAppRecipientEditModel())
                 ' Cancelling the editor ends the loop; recipients already added stay.
                 If dialog.ShowDialog(Me) <> DialogResult.OK Then Return
                 recipientResult = dialog.CommitResult
@@ -610,7 +610,7 @@ Partial Public Class FrmWhatsAppCenter
             If recipientResult.Action = VelratoWhatsAppDialogCommitAction.Cancel Then Exit While
 
             Try
-                Dim recipient As SilaWhatsAppRecipientEditModel = recipientResult.Model
+                Dim recipient As VelratoWhatsAppRecipientEditModel = recipientResult.Model
                 Dim result As VelratoWhatsAppImportResult =
                     SilaWhatsAppCenterPresenter.AddManualRecipient(AllBulkRows(), recipient.Name, recipient.Phone, Math.Max(0L, preferredAccountId))
                 AssignBulkImportResult(result)

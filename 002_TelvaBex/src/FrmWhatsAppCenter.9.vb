@@ -1,7 +1,7 @@
 Imports DevExpress.XtraGrid
 Imports DevExpress.XtraGrid.Views.Base
 Imports DevExpress.XtraGrid.Views.Grid
-Imports TelvaBex.VelratoWhatsAppCenterPresenter
+Imports TelvaBex.SilaWhatsAppCenterPresenter
 
 Partial Public Class FrmWhatsAppCenter
     Inherits DevExpress.XtraEditors.XtraForm
@@ -92,7 +92,7 @@ Partial Public Class FrmWhatsAppCenter
             ' If the resolved id differs from the approved preview's id, nothing is enqueued.
             ' FocusBulkValidation then sends the operator back to the preview button.
             If commandId <> options.BatchId Then Throw New InvalidOperationException("WA_BATCH_COMMAND_MISMATCH")
-            Dim recipients = selectedRows.Select(Function(row) New VelratoWhatsAppBatchRecipient(row.RecipientE164)).ToList()
+            Dim recipients = selectedRows.Select(Function(row) New SilaWhatsAppBatchRecipient(row.RecipientE164)).ToList()
 
             Dim batchId = _runtime.CreateBatch(
                 options,
@@ -274,7 +274,7 @@ Partial Public Class FrmWhatsAppCenter
     Private Sub RefreshTemplatesAndRules()
         ' This returns silently for non-administrators. The button handlers call
         ' VerifyAdministrator first.
-        If Not VelratoWorkspaceEffectiveAccessPolicy.IsAdministrator(_authenticatedUserNumber) OrElse _runtime Is Nothing Then
+        If Not SilaWorkspaceEffectiveAccessPolicy.IsAdministrator(_authenticatedUserNumber) OrElse _runtime Is Nothing Then
             Return
         End If
 

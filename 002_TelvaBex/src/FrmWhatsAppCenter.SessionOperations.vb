@@ -59,7 +59,7 @@ Partial Public Class FrmWhatsAppCenter
         ' The LRM marks (U+200E) keep the phone digits and any leading "+" in left-to-right order
         ' inside the Arabic sentence.
         Dim phone = If(String.IsNullOrWhiteSpace(preview.PhoneNumber), "بلا رقم بعد", ChrW(&H200E) & preview.PhoneNumber.Trim() & ChrW(&H200E))
-        lines.Add("وجدنا الجلسة «" & name & "» برقم " & phone & "، وحالتها: " & VelratoWhatsAppCenterPresenter.SessionStatusText(preview.Status) & ".")
+        lines.Add("وجدنا الجلسة «" & name & "» برقم " & phone & "، وحالتها: " & SilaWhatsAppCenterPresenter.SessionStatusText(preview.Status) & ".")
 
         ' Relinking the same session is checked first, so the replace warning never shows for it.
         If String.Equals(preview.CurrentSessionId, preview.SessionId, StringComparison.Ordinal) Then

@@ -104,7 +104,7 @@ Friend Class FrmWhatsAppRecipientEditor
             Try
                 ' An ArgumentException from NormalizePhone means the number was rejected, so the
                 ' dialog stays open with the text selected for retyping.
-                value.Phone = VelratoWhatsAppCenterPresenter.NormalizePhone(String.Empty, value.Phone)
+                value.Phone = SilaWhatsAppCenterPresenter.NormalizePhone(String.Empty, value.Phone)
             Catch ex As ArgumentException
                 DevExpress.XtraEditors.XtraMessageBox.Show(Me,
                     "رقم الهاتف غير صالح. أدخل رقمًا محليًا مثل 0912345678 أو رقمًا دوليًا يبدأ بعلامة +.",

@@ -29,7 +29,7 @@ Public Class FrmWorkspaceAccounting
     Private Sub RefreshMyWorkIfStale()
         ' My Work reloads only when every guard holds, including that this module is the
         ' scheduler's active one. A module in the background therefore never reloads on its own.
-        If _workspaceReady AndAlso Not _closing AndAlso Not IsDisposed AndAlso Not Disposing AndAlso _shell.IsMyWorkVisibleView AndAlso Not MyWorkLoads.IsLoading AndAlso MyWorkLoads.IsStale AndAlso VelratoWorkspaceActiveLoadScheduler.IsActiveModule(SchedulerModuleKey) Then
+        If _workspaceReady AndAlso Not _closing AndAlso Not IsDisposed AndAlso Not Disposing AndAlso _shell.IsMyWorkVisibleView AndAlso Not MyWorkLoads.IsLoading AndAlso MyWorkLoads.IsStale AndAlso SilaWorkspaceActiveLoadScheduler.IsActiveModule(SchedulerModuleKey) Then
             BeginMyWorkLoad()
         End If
     End Sub
@@ -270,7 +270,7 @@ Public Class FrmWorkspaceAccounting
         If ModuleDefinition Is Nothing AndAlso mainForm IsNot Nothing Then
             ModuleDefinition = mainForm.GetWorkspaceCatalogModule("Accounting")
         End If
-        _dashboardProvider = New VelratoJournalsWorkspaceDashboardProvider()
+        _dashboardProvider = New SilaJournalsWorkspaceDashboardProvider()
         ApplyWorkspaceAuthorization()
         ConfigureSourceCommands()
         BuildAdditionalCommands()
@@ -481,7 +481,7 @@ Public Class FrmWorkspaceAccounting
     ''' RefreshMyWorkIfStale checks IsActiveModule.
     ''' </summary>
     Private Sub ActivateLifecycle() Implements ISilaWorkspaceModuleLifecycle.Activate
-        VelratoWorkspaceActiveLoadScheduler.ActivateModule(SchedulerModuleKey)
+        SilaWorkspaceActiveLoadScheduler.ActivateModule(SchedulerModuleKey)
         ActivateWorkspaceView()
         If _shell.IsIndicatorsVisibleView Then ScheduleIdleAutoLoad()
     End Sub
@@ -494,7 +494,7 @@ Public Class FrmWorkspaceAccounting
         CancelIdleAutoLoad()
         LifecycleCancelPendingLoads()
         CancelMyWorkLoad()
-        VelratoWorkspaceActiveLoadScheduler.CancelModule(SchedulerModuleKey)
+        SilaWorkspaceActiveLoadScheduler.CancelModule(SchedulerModuleKey)
     End Sub
 
     ''' <summary>
@@ -518,7 +518,7 @@ Public Class FrmWorkspaceAccounting
             .CanContinue = AddressOf CanContinueIdleAutoLoad,
             .ContextKeyFactory = Function()
                                     Dim context = CreateAuthorizedDashboardContext(1)
-                                    Return VelratoWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "idle-auto", context)
+                                    Return SilaWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "idle-auto", context)
                                 End Function,
             .OnStarting = Sub() _autoLoadEligibility.RecordAutomaticLoadStarting(),
             .LoadSummaryAndVisibleChartAsync = AddressOf RunAutoAnalyticsStageAsync,
@@ -592,7 +592,7 @@ Public Class FrmWorkspaceAccounting
     End Sub
 
     Private Function IsRefreshCurrent(refreshVersion As Long) As Boolean
-        Return Interlocked.Read(_refreshVersion) = refreshVersion AndAlso Not IsDisposed AndAlso Not Disposing AndAlso VelratoWorkspaceActiveLoadScheduler.IsActiveModule(SchedulerModuleKey)
+        Return Interlocked.Read(_refreshVersion) = refreshVersion AndAlso Not IsDisposed AndAlso Not Disposing AndAlso SilaWorkspaceActiveLoadScheduler.IsActiveModule(SchedulerModuleKey)
     End Function
 
     Private Function MatchesCurrentDateSelection(context As VelratoWorkspaceDashboardContext) As Boolean
@@ -714,7 +714,7 @@ Public Class FrmWorkspaceAccounting
     End Function
 
     Private Sub UpdateSingleSurfaceVisibility()
-        VelratoWorkspaceRibbonVisibilityPolicy.ReconcileRibbon(ribbonAccountingCommands, True)
+        SilaWorkspaceRibbonVisibilityPolicy.ReconcileRibbon(ribbonAccountingCommands, True)
         VelratoWorkspaceRibbonReducePolicy.Apply(ribbonAccountingCommands)
     End Sub
 
@@ -978,7 +978,7 @@ Public Class FrmWorkspaceAccounting
         Try
             dashboard.ClearError()
             Dim snapshot As VelratoWorkspaceDashboardSnapshot
-            snapshot = Await VelratoWorkspaceAnalyticsExecutionGate.RunAsync(SchedulerModuleKey, Function(gateToken) _dashboardProvider.LoadAnalyticsAsync(context, gateToken), token, VelratoWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "analytics", context), False, "analytics")
+            snapshot = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(SchedulerModuleKey, Function(gateToken) _dashboardProvider.LoadAnalyticsAsync(context, gateToken), token, SilaWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "analytics", context), False, "analytics")
             ' A result is dropped if it was cancelled or superseded, if the form is going away, or
             ' if the user changed the date range while it loaded.
             If token.IsCancellationRequested OrElse version <> _analyticsVersion OrElse IsDisposed OrElse Disposing OrElse Not MatchesCurrentDateSelection(context) Then Return Nothing
@@ -1022,7 +1022,7 @@ Public Class FrmWorkspaceAccounting
         Try
             dashboard.ClearError()
             Dim page As VelratoWorkspaceMovementPage
-            page = Await VelratoWorkspaceAnalyticsExecutionGate.RunAsync(SchedulerModuleKey, Function(gateToken) _dashboardProvider.LoadMovementPageAsync(context, gateToken), token, VelratoWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "movement", context), False, "movement")
+            page = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(SchedulerModuleKey, Function(gateToken) _dashboardProvider.LoadMovementPageAsync(context, gateToken), token, SilaWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "movement", context), False, "movement")
             If token.IsCancellationRequested OrElse version <> _movementVersion OrElse IsDisposed OrElse Disposing OrElse Not MatchesCurrentDateSelection(context) Then Return Nothing
             Return page
         Catch ex As OperationCanceledException
@@ -1078,7 +1078,7 @@ Public Class FrmWorkspaceAccounting
         ' The label is built before the await, so the callback shows the caption as it was when
         ' the load started.
         Dim periodLabel = _journalDocumentCaption & " — هذا الأسبوع"
-        Await MyWorkLoads.LoadAsync(_lifetimeCancellation.Token, Function(token) VelratoWorkspaceMyWorkDataService.LoadJournalMyWorkAsync(loadJournals, loadAmounts, token, kpiContext), Function(result) periodLabel)
+        Await MyWorkLoads.LoadAsync(_lifetimeCancellation.Token, Function(token) SilaWorkspaceMyWorkDataService.LoadJournalMyWorkAsync(loadJournals, loadAmounts, token, kpiContext), Function(result) periodLabel)
     End Sub
 
 End Class

@@ -68,12 +68,12 @@ Public Class FrmWorkspaceForeignCurrency
     ''' a changed selection yields a different key.
     ''' </summary>
     Private Sub ScheduleIdleAutoLoad()
-        If Not SilaWorkspacePerformanceOptions.AutoLoadAnalytics OrElse
-           SilaWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceIdleAutoLoadHealthState.Healthy Then
+        If Not VelratoWorkspacePerformanceOptions.AutoLoadAnalytics OrElse
+           VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceIdleAutoLoadHealthState.Healthy Then
             moduleDashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
             Return
         End If
-        SilaWorkspaceIdleAutoLoadCoordinator.Schedule(New SilaWorkspaceIdleAutoLoadRequest() With {
+        VelratoWorkspaceIdleAutoLoadCoordinator.Schedule(New VelratoWorkspaceIdleAutoLoadRequest() With {
             .ModuleKey = SchedulerModuleKey,
             .CanExecute = Function() _autoLoadEligibility.CanStartAutomaticLoad() AndAlso CanContinueIdleAutoLoad(),
             .CanContinue = AddressOf CanContinueIdleAutoLoad,
@@ -140,7 +140,7 @@ Public Class FrmWorkspaceForeignCurrency
         End Try
     End Sub
     Private Sub CancelIdleAutoLoad()
-        SilaWorkspaceIdleAutoLoadCoordinator.CancelModule(SchedulerModuleKey)
+        VelratoWorkspaceIdleAutoLoadCoordinator.CancelModule(SchedulerModuleKey)
     End Sub
     ''' <summary>
     ''' Bumping _refreshVersion stops a running refresh between its stages. The pending reveal is
@@ -149,7 +149,7 @@ Public Class FrmWorkspaceForeignCurrency
     Private Sub LifecycleCancelPendingLoads() Implements ISilaWorkspaceModuleLifecycle.CancelPendingLoads
         Interlocked.Increment(_refreshVersion)
         _autoReveal.Abandon()
-        If SilaWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceIdleAutoLoadHealthState.Healthy Then
+        If VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceIdleAutoLoadHealthState.Healthy Then
             moduleDashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
         End If
         CancelCurrentLoad()
@@ -205,11 +205,11 @@ Public Class FrmWorkspaceForeignCurrency
     End Sub
 
     Private Sub ApplyWorkspaceTheme()
-        Appearance.BackColor = SilaWorkspaceThemeHelper.ControlColor
+        Appearance.BackColor = VelratoWorkspaceThemeHelper.ControlColor
         Appearance.Options.UseBackColor = True
-        workspaceRibbonSurface.Appearance.BackColor = SilaWorkspaceThemeHelper.WindowColor
+        workspaceRibbonSurface.Appearance.BackColor = VelratoWorkspaceThemeHelper.WindowColor
         workspaceRibbonSurface.Appearance.Options.UseBackColor = True
-        moduleDashboard.Appearance.BackColor = SilaWorkspaceThemeHelper.ControlColor
+        moduleDashboard.Appearance.BackColor = VelratoWorkspaceThemeHelper.ControlColor
         moduleDashboard.Appearance.Options.UseBackColor = True
     End Sub
 
@@ -226,7 +226,7 @@ Public Class FrmWorkspaceForeignCurrency
         If ModuleDefinition Is Nothing Then Return
         Text = ModuleDefinition.Caption
         ApplyWorkspaceAuthorization()
-        moduleDashboard.InitializeDashboard(ModuleDefinition.Caption, SilaWorkspaceThemeHelper.PrimaryColor, CanViewAmounts)
+        moduleDashboard.InitializeDashboard(ModuleDefinition.Caption, VelratoWorkspaceThemeHelper.PrimaryColor, CanViewAmounts)
         ApplyDashboardAccessState()
         BindDisplayedModule(ModuleDefinition)
         BeginReferenceLoad()
@@ -393,7 +393,7 @@ Public Class FrmWorkspaceForeignCurrency
     ''' for the eligibility rules.
     ''' </summary>
     Private Sub BeginExplicitLoad()
-        SilaWorkspaceIdleAutoLoadCoordinator.CancelForExplicitRequest(SchedulerModuleKey)
+        VelratoWorkspaceIdleAutoLoadCoordinator.CancelForExplicitRequest(SchedulerModuleKey)
         _autoLoadEligibility.RecordManualLoad()
     End Sub
 
@@ -702,8 +702,8 @@ Public Class FrmWorkspaceForeignCurrency
         If _closing OrElse IsDisposed OrElse Disposing OrElse Not _referenceLoadGate.TryBegin() Then Return
         Dim loadVersion As Integer = _dynamicRibbonManager.BeginLoad(Nothing)
         Try
-            Dim sheetsTask As Task(Of DataTable) = SilaWorkspaceReferenceCache.LoadAllowedSheetsAsync(New Integer() {19, 20}, _lifetimeCancellation.Token)
-            Dim namesTask As Task(Of DataTable) = SilaWorkspaceReferenceCache.LoadDocumentTypeNamesAsync(New Integer() {19, 20}, _lifetimeCancellation.Token)
+            Dim sheetsTask As Task(Of DataTable) = VelratoWorkspaceReferenceCache.LoadAllowedSheetsAsync(New Integer() {19, 20}, _lifetimeCancellation.Token)
+            Dim namesTask As Task(Of DataTable) = VelratoWorkspaceReferenceCache.LoadDocumentTypeNamesAsync(New Integer() {19, 20}, _lifetimeCancellation.Token)
             Await Task.WhenAll(sheetsTask, namesTask)
             ' A result that arrives after closing or after a newer ribbon load has started is
             ' discarded. A retry is posted instead.
@@ -745,7 +745,7 @@ Public Class FrmWorkspaceForeignCurrency
             _referenceLoadGate.MarkFailed()
             If _lifetimeCancellation.IsCancellationRequested OrElse IsDisposed OrElse Disposing Then Return
             moduleDashboard.ShowError("تعذر تحميل إدارة العملات الأجنبية: " & ex.Message)
-            myWork.ShowNotice("تعذر تحميل دفاتر العملات الأجنبية. " & SilaFailureDiagnostics.CustomerMessage(ex.Message, "أعد المحاولة."), True)
+            myWork.ShowNotice("تعذر تحميل دفاتر العملات الأجنبية. " & VelratoFailureDiagnostics.CustomerMessage(ex.Message, "أعد المحاولة."), True)
         End Try
     End Sub
 

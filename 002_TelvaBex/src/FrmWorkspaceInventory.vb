@@ -211,7 +211,7 @@ Public Class FrmWorkspaceInventory
 
         If _workspaceReady AndAlso Not _closing AndAlso Not IsDisposed AndAlso Not Disposing AndAlso
            _shell.IsMyWorkVisibleView AndAlso Not MyWorkLoads.IsLoading AndAlso MyWorkLoads.IsStale AndAlso
-           VelratoWorkspaceActiveLoadScheduler.IsActiveModule(SchedulerModuleKey) Then BeginMyWorkLoad()
+           SilaWorkspaceActiveLoadScheduler.IsActiveModule(SchedulerModuleKey) Then BeginMyWorkLoad()
 
     End Sub
 
@@ -516,7 +516,7 @@ Public Class FrmWorkspaceInventory
                 ' their book group, other book commands are dropped, then report and movement
                 ' groups, and everything else goes to management.
                 If movementDocType = 15 OrElse movementDocType = 16 Then AddCatalogButton(command, GetMovementGroup(movementDocType)) : Continue For
-                If VelratoWorkspaceDocumentCommandResolver.IsBookCommand(sourceItemName) Then Continue For
+                If SilaWorkspaceDocumentCommandResolver.IsBookCommand(sourceItemName) Then Continue For
                 If IsReportSourceGroup(sourceGroup) Then AddCatalogButton(command, groupInventoryReports) : Continue For
                 If IsMovementSourceGroup(sourceGroup) Then AddCatalogButton(command, GetMovementCommandGroup(sourceGroup)) : Continue For
                 inventoryCommands.Add(command)
@@ -646,7 +646,7 @@ Public Class FrmWorkspaceInventory
     Private Shared Function ResolveMaterialMovementDocumentType(command As VelratoWorkspaceCommandDefinition) As Integer
 
         If command Is Nothing Then Return 0
-        Return VelratoWorkspaceDocumentCommandResolver.ResolveDocumentType(If(command.SourceItem Is Nothing, String.Empty, command.SourceItem.Name), command.DocumentInfo, command.BaseDocumentType)
+        Return SilaWorkspaceDocumentCommandResolver.ResolveDocumentType(If(command.SourceItem Is Nothing, String.Empty, command.SourceItem.Name), command.DocumentInfo, command.BaseDocumentType)
 
     End Function
 
@@ -804,7 +804,7 @@ Public Class FrmWorkspaceInventory
 
     Private Sub IVelratoWorkspaceModuleLifecycle_Activate() Implements ISilaWorkspaceModuleLifecycle.Activate
 
-        VelratoWorkspaceActiveLoadScheduler.ActivateModule(SchedulerModuleKey)
+        SilaWorkspaceActiveLoadScheduler.ActivateModule(SchedulerModuleKey)
         ActivateWorkspaceView()
         If _shell.IsIndicatorsVisibleView Then ScheduleIdleAutoLoad()
 
@@ -817,7 +817,7 @@ Public Class FrmWorkspaceInventory
         CancelIdleAutoLoad()
         LifecycleCancelPendingLoads()
         CancelMyWorkLoad()
-        VelratoWorkspaceActiveLoadScheduler.CancelModule(SchedulerModuleKey)
+        SilaWorkspaceActiveLoadScheduler.CancelModule(SchedulerModuleKey)
 
     End Sub
 
@@ -847,7 +847,7 @@ Public Class FrmWorkspaceInventory
             .CanContinue = AddressOf CanContinueIdleAutoLoad,
             .ContextKeyFactory = Function()
                 Dim context As SilaInventoryWorkspaceContext = CreateAuthorizedInventoryContext()
-                Return VelratoWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "idle-auto", context)
+                Return SilaWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "idle-auto", context)
             End Function,
             .OnStarting = Sub() _autoLoadEligibility.RecordAutomaticLoadStarting(),
             .LoadSummaryAndVisibleChartAsync = AddressOf RunAutoSnapshotStageAsync,
@@ -943,7 +943,7 @@ Public Class FrmWorkspaceInventory
 
     Private Sub UpdateSingleSurfaceVisibility()
 
-        VelratoWorkspaceRibbonVisibilityPolicy.ReconcileRibbon(ribbonInventory, True)
+        SilaWorkspaceRibbonVisibilityPolicy.ReconcileRibbon(ribbonInventory, True)
         VelratoWorkspaceRibbonReducePolicy.Apply(ribbonInventory)
 
     End Sub
@@ -953,7 +953,7 @@ Public Class FrmWorkspaceInventory
         ' A refresh counts as current only if no newer one was started, the form is alive, and
         ' this module is still the scheduler's active module.
         Return refreshVersion = Interlocked.Read(_refreshVersion) AndAlso Not IsDisposed AndAlso Not Disposing AndAlso
-               VelratoWorkspaceActiveLoadScheduler.IsActiveModule(SchedulerModuleKey)
+               SilaWorkspaceActiveLoadScheduler.IsActiveModule(SchedulerModuleKey)
 
     End Function
 
@@ -1400,11 +1400,11 @@ Public Class FrmWorkspaceInventory
         Dim version As Integer = _snapshotVersion
         BeginLoading()
         Try
-            Dim snapshot As VelratoInventoryWorkspaceSnapshot = Await VelratoWorkspaceAnalyticsExecutionGate.RunAsync(Of VelratoInventoryWorkspaceSnapshot)(
+            Dim snapshot As VelratoInventoryWorkspaceSnapshot = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(Of VelratoInventoryWorkspaceSnapshot)(
                 SchedulerModuleKey,
-                Function(gateToken) VelratoInventoryWorkspaceDataService.LoadSnapshotAsync(context, gateToken),
+                Function(gateToken) SilaInventoryWorkspaceDataService.LoadSnapshotAsync(context, gateToken),
                 loadToken,
-                VelratoWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "snapshot", context),
+                SilaWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "snapshot", context),
                 False,
                 "snapshot")
             ' A result is dropped if the load was cancelled, a newer load started, the form is
@@ -1450,11 +1450,11 @@ Public Class FrmWorkspaceInventory
         Dim version As Integer = _movementVersion
         BeginLoading()
         Try
-            Dim page As VelratoWorkspaceMovementPage = Await VelratoWorkspaceAnalyticsExecutionGate.RunAsync(Of VelratoWorkspaceMovementPage)(
+            Dim page As VelratoWorkspaceMovementPage = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(Of VelratoWorkspaceMovementPage)(
                 SchedulerModuleKey,
-                Function(gateToken) VelratoInventoryWorkspaceDataService.LoadMovementPageAsync(context, gateToken),
+                Function(gateToken) SilaInventoryWorkspaceDataService.LoadMovementPageAsync(context, gateToken),
                 loadToken,
-                VelratoWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "movement", context),
+                SilaWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "movement", context),
                 False,
                 "movement")
             If loadToken.IsCancellationRequested OrElse version <> _movementVersion OrElse IsDisposed OrElse Disposing OrElse
@@ -1520,7 +1520,7 @@ Public Class FrmWorkspaceInventory
         If _closing OrElse IsDisposed OrElse Disposing OrElse Not _workspaceReady OrElse myWork Is Nothing OrElse
            _lifetimeCancellation Is Nothing OrElse _lifetimeCancellation.IsCancellationRequested Then Return
         Await MyWorkLoads.LoadAsync(_lifetimeCancellation.Token,
-                                    Function(token) VelratoWorkspaceMyWorkDataService.LoadInvoiceMyWorkAsync(SheetMovementTypes, False, False, token, Nothing),
+                                    Function(token) SilaWorkspaceMyWorkDataService.LoadInvoiceMyWorkAsync(SheetMovementTypes, False, False, token, Nothing),
                                     Nothing)
 
     End Sub

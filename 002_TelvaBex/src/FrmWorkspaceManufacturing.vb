@@ -171,7 +171,7 @@ Partial Public Class FrmWorkspaceManufacturing
         ' A reference error replaces the nothing-allowed state, so a later reload can run again.
         _myWorkNothingAllowedShown = False
         myWork.ShowNotice("تعذر تحميل دفاتر التصنيع. " &
-                          SilaFailureDiagnostics.CustomerMessage(ex.Message, "أعد المحاولة."), True)
+                          VelratoFailureDiagnostics.CustomerMessage(ex.Message, "أعد المحاولة."), True)
     End Sub
 
     Private Sub myWork_ReloadRequested() Handles myWork.ReloadRequested
@@ -238,7 +238,7 @@ Partial Public Class FrmWorkspaceManufacturing
         Dim firstPage = {pageWorkOrders, pageManufacturing, pageMaterialMovements}.FirstOrDefault(Function(page) page.Visible)
         ' Suppresses SelectedPageChanged while the first page is chosen programmatically.
         _changingPage = True
-        SilaWorkspaceRibbonPageSelectionPolicy.SelectInitialPage(ribbonManufacturing, firstPage)
+        VelratoWorkspaceRibbonPageSelectionPolicy.SelectInitialPage(ribbonManufacturing, firstPage)
         _changingPage = False
         BeginReferenceLoad()
     End Sub
@@ -359,7 +359,7 @@ Partial Public Class FrmWorkspaceManufacturing
                     .SheetID = sheetId,
                     .SheetName = sheetName,
                     .AllowMultiple = command.AllowMultiple}
-                SilaWorkspaceRibbonReducePolicy.ApplyItemIcon(item, command.SvgImage, command.RasterImage,
+                VelratoWorkspaceRibbonReducePolicy.ApplyItemIcon(item, command.SvgImage, command.RasterImage,
                                                               If(ModuleDefinition Is Nothing, Nothing, ModuleDefinition.SvgImage),
                                                               If(ModuleDefinition Is Nothing, Nothing, ModuleDefinition.RasterImage))
                 item.ImageOptions.SvgImageSize = Size.Empty
@@ -417,7 +417,7 @@ Partial Public Class FrmWorkspaceManufacturing
                 End If
 
                 item.Caption = command.Caption
-                item.RibbonStyle = SilaWorkspaceRibbonReducePolicy.AllowAllSizes(command.RibbonStyle)
+                item.RibbonStyle = VelratoWorkspaceRibbonReducePolicy.AllowAllSizes(command.RibbonStyle)
                 item.Enabled = command.Enabled
                 ' Every catalog button starts out visible. RestoreDocumentFallbacks and the later
                 ' sheet projection decide whether document fallback buttons are hidden again.
@@ -439,7 +439,7 @@ Partial Public Class FrmWorkspaceManufacturing
                 ' link style are then applied to that link.
                 If link Is Nothing Then link = targetGroup.ItemLinks.Add(item)
                 link.BeginGroup = command.BeginGroup
-                SilaWorkspaceRibbonReducePolicy.ApplyLinkStyle(link, command.RibbonStyle)
+                VelratoWorkspaceRibbonReducePolicy.ApplyLinkStyle(link, command.RibbonStyle)
             Next
         Next
 
@@ -601,7 +601,7 @@ Partial Public Class FrmWorkspaceManufacturing
 
     Private Sub ApplyPageVisibility()
         SilaWorkspaceRibbonVisibilityPolicy.ReconcileRibbon(ribbonManufacturing, True)
-        SilaWorkspaceRibbonReducePolicy.Apply(ribbonManufacturing)
+        VelratoWorkspaceRibbonReducePolicy.Apply(ribbonManufacturing)
         ' Decided after ReconcileRibbon has set page visibility from the generated items.
         Dim nothingAllowed As Boolean = Not pageWorkOrders.Visible AndAlso
                                         Not pageManufacturing.Visible AndAlso
@@ -625,9 +625,9 @@ Partial Public Class FrmWorkspaceManufacturing
         If firstPage Is Nothing Then Return
         _changingPage = True
         If initialSelection Then
-            SilaWorkspaceRibbonPageSelectionPolicy.SelectInitialPage(ribbonManufacturing, firstPage)
+            VelratoWorkspaceRibbonPageSelectionPolicy.SelectInitialPage(ribbonManufacturing, firstPage)
         Else
-            SilaWorkspaceRibbonPageSelectionPolicy.EnsureValidSelection(ribbonManufacturing)
+            VelratoWorkspaceRibbonPageSelectionPolicy.EnsureValidSelection(ribbonManufacturing)
         End If
         _changingPage = False
         ActivateSelectedPage()
@@ -687,7 +687,7 @@ Partial Public Class FrmWorkspaceManufacturing
         pnlRibbonHost.Visible = True
         ribbonManufacturing.Visible = True
         SilaWorkspaceRibbonVisibilityPolicy.ReconcileRibbon(ribbonManufacturing, True)
-        SilaWorkspaceRibbonReducePolicy.Apply(ribbonManufacturing)
+        VelratoWorkspaceRibbonReducePolicy.Apply(ribbonManufacturing)
         ' A failed or stale reference load is restarted when the view is shown again.
         If Not _workspaceReady AndAlso Not _closing AndAlso _referenceLoadGate.NeedsRestart Then BeginReferenceLoad()
         RefreshMyWorkIfStale()
@@ -710,19 +710,19 @@ Partial Public Class FrmWorkspaceManufacturing
     Private Sub BeginExplicitLoad()
         ' Any user-triggered load cancels the pending idle auto-load and is recorded as a manual
         ' load.
-        SilaWorkspaceIdleAutoLoadCoordinator.CancelForExplicitRequest(SchedulerModuleKey)
+        VelratoWorkspaceIdleAutoLoadCoordinator.CancelForExplicitRequest(SchedulerModuleKey)
         _autoLoadEligibility.RecordManualLoad()
     End Sub
 
     Private Sub ScheduleIdleAutoLoad()
         ' When auto-load is off or the coordinator is unhealthy, the dashboard waits for an
         ' explicit refresh instead.
-        If Not SilaWorkspacePerformanceOptions.AutoLoadAnalytics OrElse
-           SilaWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceHealthState.Healthy Then
+        If Not VelratoWorkspacePerformanceOptions.AutoLoadAnalytics OrElse
+           VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceHealthState.Healthy Then
             dashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
             Return
         End If
-        SilaWorkspaceIdleAutoLoadCoordinator.Schedule(New SilaWorkspaceIdleAutoLoadRequest() With {
+        VelratoWorkspaceIdleAutoLoadCoordinator.Schedule(New VelratoWorkspaceIdleAutoLoadRequest() With {
             .ModuleKey = SchedulerModuleKey,
             .CanExecute = Function() _autoLoadEligibility.CanStartAutomaticLoad() AndAlso CanContinueIdleAutoLoad(),
             .CanContinue = AddressOf CanContinueIdleAutoLoad,
@@ -786,7 +786,7 @@ Partial Public Class FrmWorkspaceManufacturing
     End Sub
 
     Private Sub CancelIdleAutoLoad()
-        SilaWorkspaceIdleAutoLoadCoordinator.CancelModule(SchedulerModuleKey)
+        VelratoWorkspaceIdleAutoLoadCoordinator.CancelModule(SchedulerModuleKey)
     End Sub
 
     Private Sub LifecycleCancelPendingLoads() Implements ISilaWorkspaceModuleLifecycle.CancelPendingLoads
@@ -794,7 +794,7 @@ Partial Public Class FrmWorkspaceManufacturing
         ' stage.
         Interlocked.Increment(_refreshVersion)
         _autoReveal.Abandon()
-        If SilaWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceHealthState.Healthy Then
+        If VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceHealthState.Healthy Then
             dashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
         End If
         CancelAndDispose(_analyticsCancellation)
@@ -971,7 +971,7 @@ Partial Public Class FrmWorkspaceManufacturing
 
 #Region "UI and State"
     Private Sub ApplyRibbonLayout()
-        SilaWorkspaceRibbonLayoutPolicy.Apply(ribbonManufacturing, pnlRibbonHost, VelratoWorkspaceRibbonPresentationMode.CommandPages)
+        VelratoWorkspaceRibbonLayoutPolicy.Apply(ribbonManufacturing, pnlRibbonHost, VelratoWorkspaceRibbonPresentationMode.CommandPages)
     End Sub
 
     Private Sub WorkspaceThemeChanged(sender As Object, e As EventArgs)
@@ -980,7 +980,7 @@ Partial Public Class FrmWorkspaceManufacturing
     End Sub
 
     Private Sub ApplyWorkspaceTheme()
-        Dim themeColor As Color = SilaWorkspaceThemeHelper.ControlColor
+        Dim themeColor As Color = VelratoWorkspaceThemeHelper.ControlColor
         MyBase.Appearance.BackColor = themeColor
         MyBase.Appearance.Options.UseBackColor = True
         MyBase.BackColor = themeColor
@@ -989,7 +989,7 @@ Partial Public Class FrmWorkspaceManufacturing
         pnlRibbonHost.BackColor = themeColor
         dashboard.Appearance.BackColor = themeColor
         dashboard.Appearance.Options.UseBackColor = True
-        pnlRibbonSeparator.BackColor = SilaWorkspaceThemeHelper.BorderColor
+        pnlRibbonSeparator.BackColor = VelratoWorkspaceThemeHelper.BorderColor
     End Sub
 
     Private Sub BeginLoading()
@@ -1022,7 +1022,7 @@ Partial Public Class FrmWorkspaceManufacturing
     End Sub
 
     Private Sub ClearGeneratedCommandButtons()
-        SilaWorkspaceRibbonReducePolicy.Clear(ribbonManufacturing)
+        VelratoWorkspaceRibbonReducePolicy.Clear(ribbonManufacturing)
         For Each item In _generatedCommandButtons
             RemoveHandler item.ItemClick, AddressOf CatalogCommand_ItemClick
             For Each page In {pageWorkOrders, pageManufacturing, pageMaterialMovements}
@@ -1124,7 +1124,7 @@ Partial Public Class FrmWorkspaceManufacturing
         Dim layoutToken = _dynamicRibbonManager.BeginLoad(Nothing)
         Try
             Dim sheets As DataTable = Nothing
-            sheets = Await SilaWorkspaceReferenceCache.LoadAllowedSheetsAsync(OwnedDocumentTypes, _lifetimeCancellation.Token)
+            sheets = Await VelratoWorkspaceReferenceCache.LoadAllowedSheetsAsync(OwnedDocumentTypes, _lifetimeCancellation.Token)
 
             ' After the await the form may be closing, or a newer layout load may own the ribbon.
             ' Such a result is dropped and a fresh load is queued instead of committing outdated

@@ -68,7 +68,7 @@ Partial Public Class FrmWorkspaceModuleHub
         Me.Text = Me.ModuleDefinition.Caption
         Me.workspaceRibbonSurface.BindModule(Me.ModuleDefinition)
         Me.RefreshMyWorkCommands()
-        _dashboardProvider = VelratoWorkspaceModuleDashboardProviderFactory.Create(Me.ModuleDefinition)
+        _dashboardProvider = SilaWorkspaceModuleDashboardProviderFactory.Create(Me.ModuleDefinition)
         _pagedDashboardProvider = TryCast(_dashboardProvider, ISilaWorkspacePagedModuleDashboardProvider)
         Me.ApplyWorkspaceAuthorization()
         Me.moduleDashboard.SelectView(Me.ModuleDefinition)
@@ -204,11 +204,11 @@ Partial Public Class FrmWorkspaceModuleHub
         Me.UpdateDashboardLoadingState()
 
         Try
-            Dim snapshot As SilaWorkspaceModuleDashboardSnapshot = Await VelratoWorkspaceAnalyticsExecutionGate.RunAsync(Of SilaWorkspaceModuleDashboardSnapshot)(
+            Dim snapshot As SilaWorkspaceModuleDashboardSnapshot = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(Of SilaWorkspaceModuleDashboardSnapshot)(
                 Me.SchedulerModuleKey,
                 Function(gateToken As System.Threading.CancellationToken) Me._dashboardProvider.LoadAsync(context, gateToken),
                 token,
-                VelratoWorkspaceAnalyticsSnapshotCache.BuildKey(Me.SchedulerModuleKey, "summary", context),
+                SilaWorkspaceAnalyticsSnapshotCache.BuildKey(Me.SchedulerModuleKey, "summary", context),
                 False,
                 "summary")
 
@@ -266,11 +266,11 @@ Partial Public Class FrmWorkspaceModuleHub
         Me.UpdateDashboardLoadingState()
 
         Try
-            Dim page As VelratoWorkspaceMovementPage = Await VelratoWorkspaceAnalyticsExecutionGate.RunAsync(Of VelratoWorkspaceMovementPage)(
+            Dim page As VelratoWorkspaceMovementPage = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(Of VelratoWorkspaceMovementPage)(
                 Me.SchedulerModuleKey,
                 Function(gateToken As System.Threading.CancellationToken) Me._pagedDashboardProvider.LoadMovementPageAsync(context, gateToken),
                 token,
-                VelratoWorkspaceAnalyticsSnapshotCache.BuildKey(Me.SchedulerModuleKey, "movement", context),
+                SilaWorkspaceAnalyticsSnapshotCache.BuildKey(Me.SchedulerModuleKey, "movement", context),
                 False,
                 "movement")
 
@@ -479,7 +479,7 @@ Partial Public Class FrmWorkspaceModuleHub
     End Sub
 
     Private Sub IVelratoWorkspaceModuleLifecycle_Activate() Implements ISilaWorkspaceModuleLifecycle.Activate
-        VelratoWorkspaceActiveLoadScheduler.ActivateModule(Me.SchedulerModuleKey)
+        SilaWorkspaceActiveLoadScheduler.ActivateModule(Me.SchedulerModuleKey)
         Me.ActivateWorkspaceView()
 
         ' The module is made active in the scheduler first, because IsRefreshCurrent depends on
@@ -493,7 +493,7 @@ Partial Public Class FrmWorkspaceModuleHub
         Me.CancelIdleAutoLoad()
         Me.LifecycleCancelPendingLoads()
         ' Local loads are cancelled before the scheduler releases the module.
-        VelratoWorkspaceActiveLoadScheduler.CancelModule(Me.SchedulerModuleKey)
+        SilaWorkspaceActiveLoadScheduler.CancelModule(Me.SchedulerModuleKey)
     End Sub
 
     ''' <summary>
@@ -525,7 +525,7 @@ Partial Public Class FrmWorkspaceModuleHub
                                      ' date range or data scope produces a different key.
                                      Dim context = Me.moduleDashboard.CreateContext(Me.ModuleDefinition)
                                      Me.ApplyScopeToContext(context)
-                                     Return VelratoWorkspaceAnalyticsSnapshotCache.BuildKey(Me.SchedulerModuleKey, "idle-auto", context)
+                                     Return SilaWorkspaceAnalyticsSnapshotCache.BuildKey(Me.SchedulerModuleKey, "idle-auto", context)
                                  End Function,
             .OnStarting = Sub() Me._autoLoadEligibility.RecordAutomaticLoadStarting(),
             .LoadSummaryAndVisibleChartAsync = AddressOf Me.RunAutoSummaryStageAsync,
@@ -609,7 +609,7 @@ Partial Public Class FrmWorkspaceModuleHub
     Private Function IsRefreshCurrent(refreshVersion As Long) As Boolean
         Return Threading.Interlocked.Read(Me._refreshVersion) = refreshVersion AndAlso
                Not Me._closing AndAlso Not MyBase.IsDisposed AndAlso Not MyBase.Disposing AndAlso
-               VelratoWorkspaceActiveLoadScheduler.IsActiveModule(Me.SchedulerModuleKey)
+               SilaWorkspaceActiveLoadScheduler.IsActiveModule(Me.SchedulerModuleKey)
     End Function
 
     Private Function MatchesCurrentDateSelection(context As VelratoWorkspaceModuleDashboardContext) As Boolean

@@ -73,7 +73,7 @@ Partial Public Class FrmWorkspaceReceipts
     End Sub
 
     Private Sub ApplyWorkspaceTheme()
-        Dim controlColor = SilaWorkspaceThemeHelper.ControlColor
+        Dim controlColor = VelratoWorkspaceThemeHelper.ControlColor
         Appearance.BackColor = controlColor
         Appearance.Options.UseBackColor = True
         BackColor = controlColor
@@ -86,7 +86,7 @@ Partial Public Class FrmWorkspaceReceipts
             dashboard.Appearance.Options.UseBackColor = True
         End If
 
-        pnlRibbonSeparator.BackColor = SilaWorkspaceThemeHelper.BorderColor
+        pnlRibbonSeparator.BackColor = VelratoWorkspaceThemeHelper.BorderColor
     End Sub
 
     Private Function EnsureDashboard() As UcWorkspaceReceiptsDashboard
@@ -101,7 +101,7 @@ Partial Public Class FrmWorkspaceReceipts
             .RightToLeft = RightToLeft.Yes,
             .TabIndex = 0
         }
-        newDashboard.Appearance.BackColor = SilaWorkspaceThemeHelper.ControlColor
+        newDashboard.Appearance.BackColor = VelratoWorkspaceThemeHelper.ControlColor
         newDashboard.Appearance.Options.UseBackColor = True
         pageIndicators.Controls.Add(newDashboard)
         dashboard = newDashboard
@@ -344,7 +344,7 @@ Partial Public Class FrmWorkspaceReceipts
                 button.Tag = New ReceiptSheetCommand With {.DocumentType = documentType, .SheetID = sheetID, .SheetName = sheetName}
                 button.Enabled = header.Enabled
                 button.Visibility = If(header.Visible, BarItemVisibility.Always, BarItemVisibility.Never)
-                SilaWorkspaceRibbonReducePolicy.ApplyItemIcon(button, header.SvgImage, header.RasterImage, ModuleDefinition?.SvgImage, ModuleDefinition?.RasterImage)
+                VelratoWorkspaceRibbonReducePolicy.ApplyItemIcon(button, header.SvgImage, header.RasterImage, ModuleDefinition?.SvgImage, ModuleDefinition?.RasterImage)
                 button.ImageOptions.SvgImageSize = Size.Empty
                 SilaWorkspaceDynamicRibbonManager.MoveItemLink(documentGroups, documentGroup, button)
             Next

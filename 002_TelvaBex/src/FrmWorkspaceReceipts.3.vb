@@ -131,7 +131,7 @@ Partial Public Class FrmWorkspaceReceipts
     Private Sub ClearGeneratedDocumentGroups()
         ' The reduce state is cleared before groups are removed. Groups are removed in reverse
         ' order and disposed.
-        SilaWorkspaceRibbonReducePolicy.Clear(ribbonReceiptCommands)
+        VelratoWorkspaceRibbonReducePolicy.Clear(ribbonReceiptCommands)
         For index = _generatedDocumentGroups.Count - 1 To 0 Step -1
             Dim group = _generatedDocumentGroups(index)
             pageReceipts.Groups.Remove(group)
@@ -142,7 +142,7 @@ Partial Public Class FrmWorkspaceReceipts
 
     Private Sub UpdateSingleSurfaceVisibility()
         SilaWorkspaceRibbonVisibilityPolicy.ReconcileRibbon(ribbonReceiptCommands, True)
-        SilaWorkspaceRibbonReducePolicy.Apply(ribbonReceiptCommands)
+        VelratoWorkspaceRibbonReducePolicy.Apply(ribbonReceiptCommands)
     End Sub
 
     ''' <summary>
@@ -226,8 +226,8 @@ Partial Public Class FrmWorkspaceReceipts
         Dim generation As Integer = _dynamicRibbonManager.BeginLoad(Nothing)
 
         Try
-            Dim sheetsTask = SilaWorkspaceReferenceCache.LoadAllowedSheetsAsync(_documentTypes, _lifetimeCancellation.Token)
-            Dim typesTask = SilaWorkspaceReferenceCache.LoadDocumentTypeNamesAsync(_documentTypes, _lifetimeCancellation.Token)
+            Dim sheetsTask = VelratoWorkspaceReferenceCache.LoadAllowedSheetsAsync(_documentTypes, _lifetimeCancellation.Token)
+            Dim typesTask = VelratoWorkspaceReferenceCache.LoadDocumentTypeNamesAsync(_documentTypes, _lifetimeCancellation.Token)
 
             ' Wait for both at once
             Await Task.WhenAll(sheetsTask, typesTask)
@@ -258,7 +258,7 @@ Partial Public Class FrmWorkspaceReceipts
                 _referenceLoadGate.MarkCompleted()
                 Return
             End If
-            SilaWorkspaceRibbonPageSelectionPolicy.SelectInitialPage(ribbonReceiptCommands, pageReceipts)
+            VelratoWorkspaceRibbonPageSelectionPolicy.SelectInitialPage(ribbonReceiptCommands, pageReceipts)
             ActivatePrimaryDocumentType()
             ' Readiness is set and the gate completed before the work list and idle auto-load
             ' start, because those may depend on it.

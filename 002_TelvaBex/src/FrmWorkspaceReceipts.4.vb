@@ -81,13 +81,13 @@ Partial Public Class FrmWorkspaceReceipts
         Me.BeginLoading()
         Try
             Me.dashboard.ClearError()
-            Dim snapshot = Await VelratoWorkspaceAnalyticsExecutionGate.RunAsync(
+            Dim snapshot = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(
                 Me.SchedulerModuleKey,
                 Async Function(tokenValue As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot)
                     Return Await ReceiptWorkspaceDashboardDataLoader.LoadAnalyticsAsync(Me._documentModuleService, context, tokenValue).ConfigureAwait(True)
                 End Function,
                 token,
-                VelratoWorkspaceAnalyticsSnapshotCache.BuildKey(Me.SchedulerModuleKey, "analytics", context),
+                SilaWorkspaceAnalyticsSnapshotCache.BuildKey(Me.SchedulerModuleKey, "analytics", context),
                 False,
                 "analytics")
             ' Awaiting lets a newer load, a date change or form disposal happen first, so the

@@ -26,11 +26,11 @@ Partial Public Class FrmWorkspaceReceipts
         BeginLoading()
         Try
             dashboardData.ClearError()
-            Dim result As VelratoWorkspaceMovementPage = Await VelratoWorkspaceAnalyticsExecutionGate.RunAsync(
+            Dim result As VelratoWorkspaceMovementPage = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(
                 Me.SchedulerModuleKey,
                 Function(token) Me._workspaceService.GetMovementPageAsync(context, token),
                 cancellationToken,
-                VelratoWorkspaceAnalyticsSnapshotCache.BuildKey(Me.SchedulerModuleKey, "movement", context),
+                SilaWorkspaceAnalyticsSnapshotCache.BuildKey(Me.SchedulerModuleKey, "movement", context),
                 False,
                 "movement")
             ' The await can outlive this request, so the page is dropped if it was cancelled, a

@@ -74,7 +74,7 @@ Partial Public Class FrmWorkspaceReceipts
 
     Private Function CreateMyWorkKpiContext(documentType As Integer) As SilaWorkspaceDashboardContext
         ' Indicator contexts always cover the current week and start at page 1.
-        Dim period = SilaWorkspaceDateRangeHelper.CurrentWeek(Nothing)
+        Dim period = VelratoWorkspaceDateRangeHelper.CurrentWeek(Nothing)
         Dim context As New SilaWorkspaceDashboardContext() With {
             .Mode = VelratoWorkspaceDashboardMode.Receipts,
             .DocumentType = documentType,

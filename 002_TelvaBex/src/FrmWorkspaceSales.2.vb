@@ -15,7 +15,7 @@ Partial Public Class FrmWorkspaceSales
             .RequestVersion = requestVersion
         }
 
-        Dim documentTypes = SilaWorkspaceDocumentModuleOwnershipPolicy.NormalizeOwnedDocumentTypes(InvoiceProfile)
+        Dim documentTypes = VelratoWorkspaceDocumentModuleOwnershipPolicy.NormalizeOwnedDocumentTypes(InvoiceProfile)
         ' Only as many types as there are pages are projected. Extra document types get no page,
         ' and extra pages are hidden in ApplyDocumentRibbonProjection.
         For index = 0 To Math.Min(GetDocumentPages().Length, documentTypes.Length) - 1
@@ -23,7 +23,7 @@ Partial Public Class FrmWorkspaceSales
             Dim workspaceCommand = GetWorkspaceCommand(documentType)
             Dim catalogCommand = GetCatalogDocumentCommand(documentType)
 
-            Dim projection = New SilaWorkspaceDocumentPageProjection() With {
+            Dim projection = New VelratoWorkspaceDocumentPageProjection() With {
                 .DocumentType = documentType,
                 .Command = workspaceCommand
             }
@@ -36,7 +36,7 @@ Partial Public Class FrmWorkspaceSales
             Dim canUseFallback = workspaceCommand IsNot Nothing AndAlso workspaceCommand.CanUseAsStandaloneCommand
             If SilaWorkspaceDocumentSourceProjectionPolicy.CanProjectDocumentSource(isVisibleCommand, canUseFallback, dataRows.Length) Then
                 For Each row In dataRows
-                    projection.Sheets.Add(New SilaWorkspaceDocumentSheetProjection() With {
+                    projection.Sheets.Add(New VelratoWorkspaceDocumentSheetProjection() With {
                         .SheetID = Convert.ToInt32(row("SheetID"), CultureInfo.InvariantCulture),
                         .SheetName = Convert.ToString(row("SheetName"), CultureInfo.InvariantCulture).Trim()
                     })
@@ -342,7 +342,7 @@ Partial Public Class FrmWorkspaceSales
                     .Id = ribbonSalesCommands.MaxItemId + 1,
                     .Name = "barWorkspaceInvoiceCommand" & sharedCommandItemKeys.Count.ToString(CultureInfo.InvariantCulture),
                     .LargeWidth = 100,
-                    .RibbonStyle = SilaWorkspaceRibbonReducePolicy.AllowAllSizes(commandDefinition.RibbonStyle),
+                    .RibbonStyle = VelratoWorkspaceRibbonReducePolicy.AllowAllSizes(commandDefinition.RibbonStyle),
                     .Enabled = commandDefinition.Enabled,
                     .Tag = commandDefinition
                 }
@@ -355,7 +355,7 @@ Partial Public Class FrmWorkspaceSales
                 ribbonSalesCommands.Items.Add(moduleButton)
                 Dim commandLink = moduleGroup.ItemLinks.Add(moduleButton)
                 commandLink.BeginGroup = commandDefinition.BeginGroup
-                SilaWorkspaceRibbonReducePolicy.ApplyLinkStyle(commandLink, commandDefinition.RibbonStyle)
+                VelratoWorkspaceRibbonReducePolicy.ApplyLinkStyle(commandLink, commandDefinition.RibbonStyle)
                 _generatedModuleButtons.Add(moduleButton)
             Next
         Next
@@ -384,8 +384,8 @@ Partial Public Class FrmWorkspaceSales
             documentPages(pageIndex).Visible = False
         Next
 
-        SilaWorkspaceRibbonPageSelectionPolicy.EnsureValidSelection(ribbonSalesCommands)
-        SilaWorkspaceRibbonReducePolicy.Apply(ribbonSalesCommands)
+        VelratoWorkspaceRibbonPageSelectionPolicy.EnsureValidSelection(ribbonSalesCommands)
+        VelratoWorkspaceRibbonReducePolicy.Apply(ribbonSalesCommands)
     End Sub
 
     Private Shared Sub ApplyGeneratedPageIcon(page As RibbonPage, items As IEnumerable(Of BarButtonItem))
@@ -413,7 +413,7 @@ Partial Public Class FrmWorkspaceSales
     ''' The reduce policy is cleared before the items it may refer to are removed and disposed.
     ''' </summary>
     Private Sub ClearGeneratedSheetButtons()
-        SilaWorkspaceRibbonReducePolicy.Clear(ribbonSalesCommands)
+        VelratoWorkspaceRibbonReducePolicy.Clear(ribbonSalesCommands)
         For Each button In _generatedSheetButtons
             RemoveHandler button.ItemClick, AddressOf SheetButton_ItemClick
             For Each groupItem In GetDocumentGroups()
@@ -428,7 +428,7 @@ Partial Public Class FrmWorkspaceSales
     End Sub
 
     Private Sub ClearGeneratedFallbackButtons()
-        SilaWorkspaceRibbonReducePolicy.Clear(ribbonSalesCommands)
+        VelratoWorkspaceRibbonReducePolicy.Clear(ribbonSalesCommands)
         For Each button In _generatedDocumentFallbackButtons
             RemoveHandler button.ItemClick, AddressOf AdditionalCommand_ItemClick
             For Each groupItem In GetDocumentGroups()
@@ -444,7 +444,7 @@ Partial Public Class FrmWorkspaceSales
 
     Private Sub ClearGeneratedModuleButtons()
         ' The reduce policy is cleared before the items it may refer to are removed and disposed.
-        SilaWorkspaceRibbonReducePolicy.Clear(ribbonSalesCommands)
+        VelratoWorkspaceRibbonReducePolicy.Clear(ribbonSalesCommands)
         For Each button In _generatedModuleButtons
             RemoveHandler button.ItemClick, AddressOf AdditionalCommand_ItemClick
             For Each groupItem In _generatedModuleGroups

@@ -108,20 +108,20 @@ Partial Public Class FrmWorkspaceSales
     End Sub
 
     Private Sub BeginExplicitLoad()
-        SilaWorkspaceIdleAutoLoadCoordinator.CancelForExplicitRequest(SchedulerModuleKey)
+        VelratoWorkspaceIdleAutoLoadCoordinator.CancelForExplicitRequest(SchedulerModuleKey)
         _autoLoadEligibility.RecordManualLoad()
     End Sub
 
     Private Sub ScheduleIdleAutoLoad()
         ' When auto load is turned off or the coordinator is unhealthy, the dashboard asks for a
         ' manual refresh instead.
-        If Not SilaWorkspacePerformanceOptions.AutoLoadAnalytics OrElse
-           SilaWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceModuleHealthState.Healthy Then
+        If Not VelratoWorkspacePerformanceOptions.AutoLoadAnalytics OrElse
+           VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceModuleHealthState.Healthy Then
             dashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
             Return
         End If
 
-        SilaWorkspaceIdleAutoLoadCoordinator.Schedule(New SilaWorkspaceIdleAutoLoadRequest() With {
+        VelratoWorkspaceIdleAutoLoadCoordinator.Schedule(New VelratoWorkspaceIdleAutoLoadRequest() With {
             .ModuleKey = SchedulerModuleKey,
             .CanExecute = Function() _autoLoadEligibility.CanStartAutomaticLoad() AndAlso CanContinueIdleAutoLoad(),
             .CanContinue = AddressOf CanContinueIdleAutoLoad,
@@ -166,7 +166,7 @@ Partial Public Class FrmWorkspaceSales
     End Sub
 
     Private Sub CancelIdleAutoLoad()
-        SilaWorkspaceIdleAutoLoadCoordinator.CancelModule(SchedulerModuleKey)
+        VelratoWorkspaceIdleAutoLoadCoordinator.CancelModule(SchedulerModuleKey)
     End Sub
 
     Private Sub LifecycleCancelPendingLoads() Implements ISilaWorkspaceModuleLifecycle.CancelPendingLoads
@@ -174,7 +174,7 @@ Partial Public Class FrmWorkspaceSales
         ' their results are discarded.
         Threading.Interlocked.Increment(_refreshVersion)
         _autoReveal.Abandon()
-        If SilaWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceModuleHealthState.Healthy Then
+        If VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceModuleHealthState.Healthy Then
             dashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
         End If
         ' CancelAndDispose also sets these fields to Nothing.
@@ -199,7 +199,7 @@ Partial Public Class FrmWorkspaceSales
         Dim mode = If(InvoiceProfile Is Nothing, _
                       VelratoWorkspaceRibbonPresentationMode.DocumentTypePages, _
                       InvoiceProfile.RibbonPresentationMode)
-        SilaWorkspaceRibbonLayoutPolicy.Apply(ribbonSalesCommands, pnlRibbonHost, mode)
+        VelratoWorkspaceRibbonLayoutPolicy.Apply(ribbonSalesCommands, pnlRibbonHost, mode)
     End Sub
 
     Private Sub FrmWorkspaceSales_Activated(sender As Object, e As EventArgs) Handles Me.Activated

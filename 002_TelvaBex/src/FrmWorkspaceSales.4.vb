@@ -221,7 +221,7 @@ Partial Public Class FrmWorkspaceSales
     Private Sub RefreshMyWorkIfStale()
         If Not _workspaceReady OrElse _closing OrElse IsDisposed OrElse Disposing OrElse
            _myWorkLoading OrElse Not _shell.IsMyWorkVisibleView OrElse
-           Not VelratoWorkspaceActiveLoadScheduler.IsActiveModule(SchedulerModuleKey) Then
+           Not SilaWorkspaceActiveLoadScheduler.IsActiveModule(SchedulerModuleKey) Then
             Return
         End If
         ' Loads are throttled to once per 60 seconds. If the last load finished at 10:00:00, a
@@ -363,7 +363,7 @@ Partial Public Class FrmWorkspaceSales
 
     Private Function BuildIdleAutoLoadCacheKey() As String
         Dim context = CreateAuthorizedDashboardContext(_activeDocumentType, 1)
-        Return VelratoWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "idle-auto", context)
+        Return SilaWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "idle-auto", context)
     End Function
 
     Private Sub RecordIdleAutoLoadStarting()

@@ -109,7 +109,7 @@ Partial Public Class FrmWorkspaceSales
         myWork.SetLoading(True)
 
         Try
-            Dim result = Await VelratoWorkspaceMyWorkDataService.LoadInvoiceMyWorkAsync(InvoiceProfile.DocumentTypes, loadKpis, amountsVisible, token, periodContext)
+            Dim result = Await SilaWorkspaceMyWorkDataService.LoadInvoiceMyWorkAsync(InvoiceProfile.DocumentTypes, loadKpis, amountsVisible, token, periodContext)
             ' A request that a newer one has replaced must not overwrite what is shown.
             If Not IsMyWorkRequestCurrent(version) Then Return
             myWork.ClearNotice()

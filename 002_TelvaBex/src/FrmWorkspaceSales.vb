@@ -27,7 +27,7 @@ Partial Public Class FrmWorkspaceSales
     ''' together.
     ''' </summary>
     Private Sub ApplyWorkspaceTheme()
-        Dim oControlColor As Color = SilaWorkspaceThemeHelper.ControlColor
+        Dim oControlColor As Color = VelratoWorkspaceThemeHelper.ControlColor
         MyBase.Appearance.BackColor = oControlColor
         MyBase.Appearance.Options.UseBackColor = True
         BackColor = oControlColor
@@ -36,7 +36,7 @@ Partial Public Class FrmWorkspaceSales
         pnlRibbonHost.BackColor = oControlColor
         dashboard.Appearance.BackColor = oControlColor
         dashboard.Appearance.Options.UseBackColor = True
-        pnlRibbonSeparator.BackColor = SilaWorkspaceThemeHelper.BorderColor
+        pnlRibbonSeparator.BackColor = VelratoWorkspaceThemeHelper.BorderColor
     End Sub
 
     Public Property WorkspaceRibbonCommands As List(Of SilaWorkspaceRibbonCommand)
@@ -112,7 +112,7 @@ Partial Public Class FrmWorkspaceSales
 
         ' Document types are normalized before the dashboard provider and the ribbon projection
         ' read them, so both see the same list.
-        InvoiceProfile.DocumentTypes = SilaWorkspaceDocumentModuleOwnershipPolicy.
+        InvoiceProfile.DocumentTypes = VelratoWorkspaceDocumentModuleOwnershipPolicy.
             NormalizeOwnedDocumentTypes(InvoiceProfile)
         _dashboardProvider = New SilaInvoiceWorkspaceDashboardProvider(InvoiceProfile)
         ApplyWorkspaceAuthorization()
@@ -125,7 +125,7 @@ Partial Public Class FrmWorkspaceSales
         ApplyRibbonLayout()
         ' _changingPage is set only around the programmatic selection of the first visible page.
         _changingPage = True
-        SilaWorkspaceRibbonPageSelectionPolicy.SelectInitialPage(ribbonSalesCommands, GetFirstVisiblePage())
+        VelratoWorkspaceRibbonPageSelectionPolicy.SelectInitialPage(ribbonSalesCommands, GetFirstVisiblePage())
         _changingPage = False
         ' Reference data starts loading last, after the ribbon and dashboard exist.
         BeginReferenceLoad()
@@ -135,7 +135,7 @@ Partial Public Class FrmWorkspaceSales
         Dim oProjection = CreateDocumentRibbonProjection(
             Nothing,
             0,
-            SilaWorkspaceAuthorizationService.CurrentScopeIdentity())
+            VelratoWorkspaceAuthorizationService.CurrentScopeIdentity())
         CommitDocumentRibbonProjection(oProjection)
     End Sub
 

@@ -411,7 +411,7 @@ Partial Public Class FrmZaldaTorClient
     ''' المتبقي وعدد الأخطاء واللقطات.
     ''' </summary>
     Private Sub RefreshProblemRecordingState()
-        Dim recordingUntil As System.Nullable(Of DateTime) = SilaWorkspacePerformanceOptions.RecordingUntilUtc
+        Dim recordingUntil As System.Nullable(Of DateTime) = VelratoWorkspacePerformanceOptions.RecordingUntilUtc
         ' Recording is active only while its end time lies in the future. An end time that has
         ' passed reads as stopped even without StopRecording.
         Dim active As Boolean = recordingUntil.HasValue AndAlso recordingUntil.Value > DateTime.UtcNow
@@ -463,14 +463,14 @@ Partial Public Class FrmZaldaTorClient
     End Sub
 
     Private Sub ProblemRecordClick(ByVal sender As Object, ByVal e As EventArgs) Handles BtnProblemRecord.Click
-        Dim recordingUntil As System.Nullable(Of DateTime) = SilaWorkspacePerformanceOptions.RecordingUntilUtc
+        Dim recordingUntil As System.Nullable(Of DateTime) = VelratoWorkspacePerformanceOptions.RecordingUntilUtc
         ' A click while recording stops it, so one button both starts and stops.
         If recordingUntil.HasValue AndAlso recordingUntil.Value > DateTime.UtcNow Then
             ProblemStopClick(sender, e)
             Return
         End If
         Try
-            SilaWorkspacePerformanceOptions.StartRecording(
+            VelratoWorkspacePerformanceOptions.StartRecording(
                 30, CLng(TelvaBexModule.OBJ.ToDec(TelvaBexModule.User, Nothing)), True)
             SetProblemStatusNote("تُلتقط الأخطاء تلقائيًا أثناء التسجيل. " &
                 "أعد المشكلة ثم أوقف التسجيل وأرفقه بالطلب")
@@ -483,7 +483,7 @@ Partial Public Class FrmZaldaTorClient
 
     Private Sub ProblemStopClick(ByVal sender As Object, ByVal e As EventArgs) Handles BtnProblemStop.Click
         Try
-            SilaWorkspacePerformanceOptions.StopRecording()
+            VelratoWorkspacePerformanceOptions.StopRecording()
             SetProblemStatusNote("توقف التسجيل. اضغط «إرفاق التسجيل» لإرفاقه")
         Catch ex As Exception
             PresentSupportException(ex, "إيقاف تسجيل المشكلة", interactive:=False)
@@ -546,7 +546,7 @@ Partial Public Class FrmZaldaTorClient
             Dim failure As SilaFailureRecord =
                 If(request.LastFailure IsNot Nothing AndAlso
                    request.LastFailure.Reference = reference,
-                   request.LastFailure, SilaFailureDiagnostics.FindRecent(reference))
+                   request.LastFailure, VelratoFailureDiagnostics.FindRecent(reference))
             If failure IsNot Nothing Then
                 entries.Add(New KeyValuePair(Of String, Byte())(
                     "تشخيص-" & reference & ".txt",

@@ -28,7 +28,7 @@ Public NotInheritable Class HospitalAdmissionUi
     End Function
 
     Public Shared Function CanOpenDoctorFollowUp() As Boolean
-        Return HasPermission("BarHospitalDoctorCard") AndAlso SilaModuleAccessService.PermissionAvailable("BarHospitalDoctorCard")
+        Return HasPermission("BarHospitalDoctorCard") AndAlso VelratoModuleAccessService.PermissionAvailable("BarHospitalDoctorCard")
     End Function
 
     Public Shared Sub OpenDoctorFollowUp(ByVal owner As Form, ByVal enterNo As Long)
@@ -52,7 +52,7 @@ Public NotInheritable Class HospitalAdmissionUi
         Dim doctorForm As New FrmDoctorCard With {
             .PendingFollowUpEnterNo = enterNo
         }
-        SilaFormPlacement.CenterOnOwner(doctorForm, owner, True)
+        VelratoFormPlacement.CenterOnOwner(doctorForm, owner, True)
         doctorForm.Show(owner)
     End Sub
 
@@ -157,7 +157,7 @@ Public NotInheritable Class HospitalAdmissionUi
             ' A missing book row or a missing BranchID column counts as usable. Only an error
             ' while reading denies the book.
             If dt Is Nothing OrElse dt.Rows.Count = 0 OrElse Not dt.Columns.Contains("BranchID") Then Return True
-            Return SilaBranchScope.BookAllowed(SilaDimensionTags.ToId(dt.Rows(0)("BranchID")))
+            Return VelratoBranchScope.BookAllowed(SilaDimensionTags.ToId(dt.Rows(0)("BranchID")))
         Catch
             Return False
         End Try

@@ -1500,7 +1500,7 @@ Public NotInheritable Class HospitalBootstrapService
                      item.SourceRow.ToString(CultureInfo.InvariantCulture) &
                      If(String.IsNullOrWhiteSpace(item.SourceName),
                         "", " / " & item.SourceName)}}}
-            Dim createdItem = SilaItemCreationService.CreateItemWithinTransaction(
+            Dim createdItem = VelratoItemCreationService.CreateItemWithinTransaction(
                 request, connection, transaction)
             If Not createdItem.IsSuccess Then Throw New InvalidOperationException(
                 createdItem.UserMessage & " " & createdItem.Diagnostic)
@@ -1548,7 +1548,7 @@ Public NotInheritable Class HospitalBootstrapService
                                             ByVal pendingItems As Integer)
         ' Existing categories are passed through the hierarchy service so invalid ones fail before
         ' any write.
-        Dim hierarchy = SilaItemCategoryHierarchyService.Load(connection, transaction)
+        Dim hierarchy = VelratoItemCategoryHierarchyService.Load(connection, transaction)
         Dim pendingCategories As Integer = 0
         For Each categoryName In CategoryDefinitions().Values
             Dim categoryId = FindCategory(connection, transaction, categoryName)

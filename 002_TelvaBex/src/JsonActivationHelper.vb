@@ -100,7 +100,7 @@ Public Module JsonActivationHelper
             Dim currentFingerprint As String = SilaActivationRuntime.GetCurrentDeviceFingerprint()
             ' The serial must bind to this device. With verified evidence, an empty fingerprint is
             ' also refused.
-            If SilaDeviceBindingPolicy.Evaluate(System_Serial, currentFingerprint, True) <> SilaDeviceBindingResult.Match OrElse
+            If VelratoDeviceBindingPolicy.Evaluate(System_Serial, currentFingerprint, True) <> SilaDeviceBindingResult.Match OrElse
                     (verifiedMachineEvidence AndAlso String.IsNullOrWhiteSpace(currentFingerprint)) Then
                 Throw New InvalidOperationException("Current device identity could not be verified.")
             End If
@@ -253,7 +253,7 @@ Public Module JsonActivationHelper
 
                     Dim activationBytes As Byte() = DorteNex.Encrypted_Decrypted.AES_Encrypt(
                         Encoding.UTF8.GetBytes(json), JsonpasswordBytes)
-                    activationBytes = SilaActivationMachineProtection.Protect(
+                    activationBytes = VelratoActivationMachineProtection.Protect(
                         activationBytes, EffectiveApplicationCode(), System_Serial)
 
                     ' The bytes the store returns are decoded again. Code, serial and flag must
@@ -342,7 +342,7 @@ Public Module JsonActivationHelper
                 If current Is Nothing OrElse
                    Not current.IsMachineProtected OrElse
                    Not String.Equals(current.System_ACTIVATION, activationCode, StringComparison.Ordinal) OrElse
-                   SilaDeviceBindingPolicy.Evaluate(
+                   VelratoDeviceBindingPolicy.Evaluate(
                         current.System_Serial,
                         SilaActivationRuntime.GetCurrentDeviceFingerprint(),
                         True) <> SilaDeviceBindingResult.Match Then
@@ -359,7 +359,7 @@ Public Module JsonActivationHelper
                 Dim encrypted = DorteNex.Encrypted_Decrypted.AES_Encrypt(
                     Encoding.UTF8.GetBytes(JsonConvert.SerializeObject(current)), JsonpasswordBytes)
                 CreateDurableStore().SaveAndVerify(
-                    SilaActivationMachineProtection.Protect(encrypted, EffectiveApplicationCode(), current.System_Serial))
+                    VelratoActivationMachineProtection.Protect(encrypted, EffectiveApplicationCode(), current.System_Serial))
                 Return True
             End Function)
     End Sub
@@ -374,10 +374,10 @@ Public Module JsonActivationHelper
     ''' </summary>
     Private Function DeserializePayload(ByVal encryptedBytes As Byte()) As LicenseJsonData
         If encryptedBytes Is Nothing OrElse encryptedBytes.Length = 0 Then Return Nothing
-        Dim isProtected = SilaActivationMachineProtection.IsProtectedPayload(encryptedBytes)
+        Dim isProtected = VelratoActivationMachineProtection.IsProtectedPayload(encryptedBytes)
         Dim protectedLicenseIdentity As String = Nothing
         If isProtected Then
-            encryptedBytes = SilaActivationMachineProtection.Unprotect(
+            encryptedBytes = VelratoActivationMachineProtection.Unprotect(
                 encryptedBytes, EffectiveApplicationCode(), protectedLicenseIdentity)
         End If
         Dim decryptedBytes As Byte() =
@@ -465,7 +465,7 @@ Public Module JsonActivationHelper
         Try
             Dim model = DeserializePayload(bytes)
             Return model IsNot Nothing AndAlso model.IsMachineProtected AndAlso
-                SilaDeviceBindingPolicy.Evaluate(model.System_Serial, SilaActivationRuntime.GetCurrentDeviceFingerprint(), True) =
+                VelratoDeviceBindingPolicy.Evaluate(model.System_Serial, SilaActivationRuntime.GetCurrentDeviceFingerprint(), True) =
                     SilaDeviceBindingResult.Match AndAlso IsSemanticallyValidModel(model)
         Catch
             Return False
@@ -480,7 +480,7 @@ Public Module JsonActivationHelper
         Try
             Dim model = DeserializePayload(bytes)
             Return model IsNot Nothing AndAlso model.IsMachineProtected AndAlso
-                   SilaDeviceBindingPolicy.Evaluate(
+                   VelratoDeviceBindingPolicy.Evaluate(
                        model.System_Serial,
                        SilaActivationRuntime.GetCurrentDeviceFingerprint(),
                        True) = SilaDeviceBindingResult.Match AndAlso

@@ -66,7 +66,7 @@ Public NotInheritable Class LabExternalJournalPoster
             ' rounds to at most three decimals, e.g. 12.34567 becomes "12.346" and 150.50 becomes
             ' "150.5". Both lines use this same string, so the entry balances.
             Dim amountSql = amount.ToString("0.###", Globalization.CultureInfo.InvariantCulture)
-            Dim journal = SilaHospitalJournalWriter.Begin(cnPost)
+            Dim journal = VelratoHospitalJournalWriter.Begin(cnPost)
             If journal Is Nothing Then Throw New InvalidOperationException("تعذر بدء معاملة قيد Lab to Lab؛ لم يتم تغيير أي بيانات.")
             Try
                 Dim qaidId As Long

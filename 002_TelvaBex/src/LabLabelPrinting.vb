@@ -55,10 +55,10 @@ Public NotInheritable Class LabLabelPrinting
     Public Shared Function LabelsAtReception() As Boolean
         Try
             If TelvaBexModule.ProgDr IsNot Nothing AndAlso TelvaBexModule.ProgDr.Table.Columns.Contains("LabLabelsAtReception") Then
-                Return Not TelvaBexModule.ProgDr.IsNull("LabLabelsAtReception") AndAlso VelratoExpiryDateSettings.IsOn(Convert.ToString(TelvaBexModule.ProgDr("LabLabelsAtReception")))
+                Return Not TelvaBexModule.ProgDr.IsNull("LabLabelsAtReception") AndAlso SilaExpiryDateSettings.IsOn(Convert.ToString(TelvaBexModule.ProgDr("LabLabelsAtReception")))
             End If
             Dim value As String = TelvaBexModule.OBJ.GetValue(ReceptionQuery, "LabLabelsAtReception")
-            Return value <> "" AndAlso VelratoExpiryDateSettings.IsOn(value)
+            Return value <> "" AndAlso SilaExpiryDateSettings.IsOn(value)
         Catch
             Return False
         End Try

@@ -25,7 +25,7 @@ Public NotInheritable Class VelratoActivationReplacementService
         Using sql As New SqlClient.SqlConnection(_connection)
             Try
                 sql.Open()
-                Dim wire = VelratoDeviceIdentity.ForServer(sql, fingerprint, 8)
+                Dim wire = SilaDeviceIdentity.ForServer(sql, fingerprint, 8)
                 Using cmd As New SqlClient.SqlCommand("lic.usp_PreflightActivationReplacement", sql) With {
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = 8

@@ -44,7 +44,7 @@ Friend NotInheritable Class SilaFinancialCostScope
         Dim isAdministrator = subject.UserNo = 0 OrElse SilaPermissionEvaluator.EvaluateLegacyPermissionFor(subject, "ShowAllBranches", False).ExecuteAllowed
         Dim actorBranches As New HashSet(Of Long)
         ' A non-positive allowed branch id means the main branch.
-        For Each branchId In SilaBranchService.AllowedBranchIds(connection, transaction, subject.UserNo) : actorBranches.Add(If(branchId > 0, branchId, mainBranchId)) : Next
+        For Each branchId In VelratoBranchService.AllowedBranchIds(connection, transaction, subject.UserNo) : actorBranches.Add(If(branchId > 0, branchId, mainBranchId)) : Next
         Dim workBranchVisible = False, defaultCostVisible = False
         For Each row As DataRow In branches.Rows
             Dim branchId = Convert.ToInt64(row("BranchID"), Globalization.CultureInfo.InvariantCulture)

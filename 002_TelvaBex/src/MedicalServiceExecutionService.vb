@@ -859,11 +859,11 @@ Public NotInheritable Class MedicalServiceExecutionService
         ReadAttachments(context, user)
         Using connection = ContextConnection(context)
             ' Schema setup runs before, and outside, the Serializable transaction.
-            SilaArchiveGroups.EnsureSchema(connection)
+            VelratoArchiveGroups.EnsureSchema(connection)
             ' Serializable keeps what the group change reads range-locked until commit.
             Using tx = connection.BeginTransaction(IsolationLevel.Serializable)
                 Dim current = ValidateContext(connection, tx, context, user, "Attach", True, False, True)
-                SilaArchiveGroups.Change(connection, tx, current.FatoraID, current.DocumentType,
+                VelratoArchiveGroups.Change(connection, tx, current.FatoraID, current.DocumentType,
                                          current.MedicalServiceID, user, action, name, replacement, selected)
                 UpdateExecution(connection, tx, current, user)
                 EventRow(connection, tx, current.MedicalServiceID, "AttachmentGroupChanged",

@@ -18,7 +18,7 @@ Friend NotInheritable Class SilaNativeJournalAnalysis
         Dim table As DataTable
         Using SilaReportStudioService.EnterActor(context)
             SilaReportStudioService.Demand(context)
-            If Not context.ReportAllowed("BarQaidHaraka") OrElse Not SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then
+            If Not context.ReportAllowed("BarQaidHaraka") OrElse Not VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then
                 Throw New UnauthorizedAccessException("تقرير حركة القيود غير متاح لهذا المستخدم.")
             End If
             ' A user locked to a cost center always reads that center. Passing 0 selects it,
@@ -181,7 +181,7 @@ Friend NotInheritable Class SilaNativeAccountingAnalysis
         table.Columns.Add("GrossIncome", GetType(Decimal)) : table.Columns.Add("NetProfit", GetType(Decimal)) : table.Columns.Add("ReportScope", GetType(String))
         Using SilaReportStudioService.EnterActor(context)
             SilaReportStudioService.Demand(context)
-            If Not context.ReportAllowed("BarFinalReport") OrElse Not SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then Throw New UnauthorizedAccessException("هذا التقرير غير متاح لهذا المستخدم.")
+            If Not context.ReportAllowed("BarFinalReport") OrElse Not VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then Throw New UnauthorizedAccessException("هذا التقرير غير متاح لهذا المستخدم.")
             Dim userCostId As Long = 0
             If SilaReportDimensions.UserLockedToCostCenter() Then
                 userCostId = Convert.ToInt64(context.UserRow("TreeCostID"), CultureInfo.InvariantCulture)
@@ -244,7 +244,7 @@ Friend NotInheritable Class SilaNativeFinancialStatementsRead
 
     Private Shared Sub DemandAccess(context As VelratoReportStudioContext)
         SilaReportStudioService.DemandCurrentAuthority(context)
-        If Not context.ReportAllowed("BarFinancialStatements") OrElse Not SilaModuleAccessService.ScopeAvailable("FinancialSheets") OrElse Not SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then
+        If Not context.ReportAllowed("BarFinancialStatements") OrElse Not VelratoModuleAccessService.ScopeAvailable("FinancialSheets") OrElse Not VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then
             Throw New UnauthorizedAccessException("لا توجد صلاحية أو ترخيص القوائم المالية والمبالغ.")
         End If
     End Sub
@@ -254,7 +254,7 @@ Friend NotInheritable Class SilaNativeFinancialStatementsRead
         Using SilaReportStudioService.EnterActor(context)
             DemandAccess(context)
             Using reportRead = SilaCapturedFinancialRead.Begin(context)
-                table = SilaFinancialStatementsSchemaService.LoadPeriodsReadOnly(context.Source)
+                table = VelratoFinancialStatementsSchemaService.LoadPeriodsReadOnly(context.Source)
                 reportRead.CompleteRead()
             End Using
         End Using

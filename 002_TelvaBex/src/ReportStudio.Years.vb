@@ -279,7 +279,7 @@ Friend NotInheritable Class SilaReportStudioYears
         Catch ex As OperationCanceledException
             Throw
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "ReportStudio.Years", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "ReportStudio.Years", "", Nothing)
             Return SilaReportProviderResult.Failed(SilaReportProviderState.Unavailable,
                                                   "تعذر جمع بيانات السنوات المؤرشفة.")
         End Try
@@ -342,7 +342,7 @@ Friend NotInheritable Class SilaReportStudioYears
             .FreeQuerySql = base.FreeQuerySql,
             .FreeQueryPurpose = base.FreeQueryPurpose,
             .Params = If(base.Params Is Nothing, New JObject, CType(base.Params.DeepClone(), JObject)),
-            .Period = If(base.Period Is Nothing, Nothing, New SilaReportPeriod With {
+            .Period = If(base.Period Is Nothing, Nothing, New VelratoReportPeriod With {
                 .Preset = base.Period.Preset,
                 .FromKey = base.Period.FromKey,
                 .ToKey = base.Period.ToKey

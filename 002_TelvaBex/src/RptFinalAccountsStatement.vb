@@ -42,7 +42,7 @@ Public Class RptFinalAccountsStatement
             End If
         Next
 
-        Dim format = VelratoFinalAccountsOutputService.AccountingAmountFormat(amountFormat)
+        Dim format = SilaFinalAccountsOutputService.AccountingAmountFormat(amountFormat)
         For Each cellName In {"ValueDebitPartial", "ValueDebitTotal", "ValueCreditPartial", "ValueCreditTotal"}
             Dim cell = TryCast(Me.FindControl(cellName, True), XRTableCell)
             If cell IsNot Nothing Then

@@ -30,7 +30,7 @@ Partial Public Class RptMarbleInvoice
         ' source.
         If header Is Nothing Then Throw New ArgumentNullException(NameOf(header))
         ' Everything printed below reads this projected table, not the raw source.
-        Dim printed As DataTable = VelratoMarbleReportProjection.CreateSafeTable(source, mode, canViewWorkerWages)
+        Dim printed As DataTable = SilaMarbleReportProjection.CreateSafeTable(source, mode, canViewWorkerWages)
         ' The sketch work order matches none of these mode checks, so it shows no detail, summary
         ' or header section.
         Dim showCommerce As Boolean = mode = SilaMarblePrintMode.CustomerInvoice OrElse mode = SilaMarblePrintMode.ServicesInvoice
@@ -65,11 +65,11 @@ Partial Public Class RptMarbleInvoice
         SetReportParameter("CharTotal", header.AmountInWords)
         SetReportParameter("QrText", header.QrText)
         SetReportParameter("UserName", header.UserName)
-        SetReportParameter("GrossTotal", VelratoMarbleReportProjection.Total(printed, "GrossAmount"))
-        SetReportParameter("DiscountTotal", VelratoMarbleReportProjection.Total(printed, "DiscountAmount"))
-        SetReportParameter("NetTotal", VelratoMarbleReportProjection.Total(printed, "NetAmount"))
-        SetReportParameter("WorkerTotal", VelratoMarbleReportProjection.Total(printed, "WorkerAmount"))
-        SetReportParameter("SaleTotal", VelratoMarbleReportProjection.Total(printed, "SaleAmount"))
+        SetReportParameter("GrossTotal", SilaMarbleReportProjection.Total(printed, "GrossAmount"))
+        SetReportParameter("DiscountTotal", SilaMarbleReportProjection.Total(printed, "DiscountAmount"))
+        SetReportParameter("NetTotal", SilaMarbleReportProjection.Total(printed, "NetAmount"))
+        SetReportParameter("WorkerTotal", SilaMarbleReportProjection.Total(printed, "WorkerAmount"))
+        SetReportParameter("SaleTotal", SilaMarbleReportProjection.Total(printed, "SaleAmount"))
         ' The sale caption and total appear only when the column exists and at least one row has a
         ' value. The total parameter is set either way.
         Dim showSale As Boolean = printed.Columns.Contains("SaleAmount") AndAlso printed.Rows.Cast(Of DataRow)().Any(Function(printedRow) Not printedRow.IsNull("SaleAmount"))

@@ -70,7 +70,7 @@ Public Class RptMarbleWagesSheet
         SetReportParameter("TechnicianCaption", If(String.IsNullOrWhiteSpace(header.TechnicianCaption), "كل الفنيين", header.TechnicianCaption))
         SetReportParameter("CharTotal", header.AmountInWords)
         SetReportParameter("UserName", header.UserName)
-        SetReportParameter("WagesTotal", VelratoMarbleReportProjection.Total(safeSource, "Amount"))
+        SetReportParameter("WagesTotal", SilaMarbleReportProjection.Total(safeSource, "Amount"))
         ' The summary is built from the raw source, not from safeSource.
         VelratoMarbleSummaryLayout.Apply(Me, VelratoMarbleSummaryBuilder.BuildForWagesSheet(source), Nothing)
 

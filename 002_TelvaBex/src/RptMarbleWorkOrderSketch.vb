@@ -15,7 +15,7 @@ Public Class RptMarbleWorkOrderSketch
         End If
 
         Dim printable As DataTable =
-            VelratoMarbleReportProjection.CreateSafeTable(
+            SilaMarbleReportProjection.CreateSafeTable(
                 source,
                 SilaMarblePrintMode.SketchWorkOrder,
                 False)

@@ -43,7 +43,7 @@ Public Class RptMarbleWorkerStatement
         SetReportParameter("UserName", header.UserName)
         ' The total and count come from the projection, so they match the printed rows, with null
         ' wages counted as 0.
-        SetReportParameter("WorkerTotal", VelratoMarbleReportProjection.Total(projection, "WageAmount"))
+        SetReportParameter("WorkerTotal", SilaMarbleReportProjection.Total(projection, "WageAmount"))
         SetReportParameter("OperationCount", projection.Rows.Count)
 
         Dim logoPicture As DevExpress.XtraReports.UI.XRPictureBox = TryCast(FindControl("Logo", True), DevExpress.XtraReports.UI.XRPictureBox)

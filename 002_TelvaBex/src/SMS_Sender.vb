@@ -65,7 +65,7 @@ Module SMS_Sender
 
         Dim usedCompanyTitle As String = (If(companyTitle, "")).Trim
         If usedCompanyTitle = "" Then
-            usedCompanyTitle = Convert.ToString(SilaReadOnlyDataLoader.GetCachedScalar("TblInfo.Titel", "SELECT Titel FROM TblInfo", 30))
+            usedCompanyTitle = Convert.ToString(VelratoReadOnlyDataLoader.GetCachedScalar("TblInfo.Titel", "SELECT Titel FROM TblInfo", 30))
         End If
 
         Return usedTemplate.
@@ -109,7 +109,7 @@ Module SMS_Sender
 
         Dim usedCompanyTitle As String = (If(companyTitle, "")).Trim
         If usedCompanyTitle = "" Then
-            usedCompanyTitle = Convert.ToString(SilaReadOnlyDataLoader.GetCachedScalar("TblInfo.Titel", "SELECT Titel FROM TblInfo", 30))
+            usedCompanyTitle = Convert.ToString(VelratoReadOnlyDataLoader.GetCachedScalar("TblInfo.Titel", "SELECT Titel FROM TblInfo", 30))
         End If
 
         Return "السيد " & (If(row.SMS_TreeName, "")).Trim & vbCrLf &
@@ -346,7 +346,7 @@ Module SMS_Sender
         Dim ApiKey As String = Convert.ToString(ProgDr("SMSApiKey")).Trim
         Dim SecretKey As String = Convert.ToString(ProgDr("SMSSecretKey")).Trim
         Dim CallerID As String = Convert.ToString(ProgDr("SMSCallerID")).Trim
-        Dim CompanyTitle As String = Convert.ToString(SilaReadOnlyDataLoader.GetCachedScalar("TblInfo.Titel", "SELECT Titel FROM TblInfo", 30))
+        Dim CompanyTitle As String = Convert.ToString(VelratoReadOnlyDataLoader.GetCachedScalar("TblInfo.Titel", "SELECT Titel FROM TblInfo", 30))
 
         Dim DebtRows As List(Of VelratoSmsDebtRow) = (If(rows, New List(Of VelratoSmsDebtRow)())).Where(Function(item) item IsNot Nothing).ToList
         Result.TotalCount = DebtRows.Count

@@ -37,7 +37,7 @@ Public NotInheritable Class SilaBranchReplayPayloads
         End If
         body("control_id") = model.ControlId
         body("offline") = OfflineBlock(model.Ref, model.Device, model.CapturedUtc, model.LocalDate)
-        Return SilaOfflineCanonicalJson.Write(body)
+        Return VelratoOfflineCanonicalJson.Write(body)
     End Function
 
     '*** Volatile Replay buffer: build the rigid account create body
@@ -56,7 +56,7 @@ Public NotInheritable Class SilaBranchReplayPayloads
         If Not String.IsNullOrWhiteSpace(model.Note) Then body("note") = model.Note.Trim()
         If model.CurrencyId > 0 Then body("currency_id") = model.CurrencyId
         body("offline") = OfflineBlock(model.Ref, model.Device, model.CapturedUtc, model.LocalDate)
-        Return SilaOfflineCanonicalJson.Write(body)
+        Return VelratoOfflineCanonicalJson.Write(body)
     End Function
 
     ''' <summary>
@@ -170,12 +170,12 @@ Public NotInheritable Class SilaBranchReplayPayloads
     Public Shared Function BuildTransfer(model As VelratoBranchTransferCapture) As String
         '*** Volatile Replay buffer: build the rigid receipt.transfer body
         '    (canonical form).
-        Return SilaOfflineCanonicalJson.Write(TransferBody(model, True))
+        Return VelratoOfflineCanonicalJson.Write(TransferBody(model, True))
     End Function
 
     Public Shared Function BuildTransferOnline(model As VelratoBranchTransferCapture) As String
         '*** Volatile Replay buffer: the transfer body without offline keys.
-        Return SilaOfflineCanonicalJson.Write(TransferBody(model, False))
+        Return VelratoOfflineCanonicalJson.Write(TransferBody(model, False))
     End Function
 
     Public Shared Function CurrencyBody(model As VelratoBranchCurrencyCapture,
@@ -247,12 +247,12 @@ Public NotInheritable Class SilaBranchReplayPayloads
     Public Shared Function BuildCurrency(model As VelratoBranchCurrencyCapture) As String
         '*** Volatile Replay buffer: build the rigid currency-kind body
         '    (canonical form).
-        Return SilaOfflineCanonicalJson.Write(CurrencyBody(model, True))
+        Return VelratoOfflineCanonicalJson.Write(CurrencyBody(model, True))
     End Function
 
     Public Shared Function BuildCurrencyOnline(model As VelratoBranchCurrencyCapture) As String
         '*** Volatile Replay buffer: the currency body without offline keys.
-        Return SilaOfflineCanonicalJson.Write(CurrencyBody(model, False))
+        Return VelratoOfflineCanonicalJson.Write(CurrencyBody(model, False))
     End Function
 
     Public Shared Function AccountEditBody(model As VelratoBranchCardEdit) As JObject
@@ -272,7 +272,7 @@ Public NotInheritable Class SilaBranchReplayPayloads
     Public Shared Function BuildAccountEdit(model As VelratoBranchCardEdit) As String
         '*** Volatile Replay buffer: build the rigid account.update body
         '    (canonical form).
-        Return SilaOfflineCanonicalJson.Write(AccountEditBody(model))
+        Return VelratoOfflineCanonicalJson.Write(AccountEditBody(model))
     End Function
 
     Public Shared Function ItemEditBody(model As VelratoBranchCardEdit) As JObject
@@ -330,7 +330,7 @@ Public NotInheritable Class SilaBranchReplayPayloads
     Public Shared Function BuildItemEdit(model As VelratoBranchCardEdit) As String
         '*** Volatile Replay buffer: build the rigid item.update body
         '    (canonical form).
-        Return SilaOfflineCanonicalJson.Write(ItemEditBody(model))
+        Return VelratoOfflineCanonicalJson.Write(ItemEditBody(model))
     End Function
 
 End Class

@@ -84,7 +84,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
             "CASE WHEN ISNULL(f.DocumentWait,0)=1 THEN N'" & PendingStatusText & "' WHEN ISNULL(f.FatoraType,0)=2 THEN N'" & ReservedStatusText & "' ELSE N'" & ApprovedStatusText & "' END AS StatusText, " &
             "CASE WHEN " & pendingCondition & " THEN " & PendingStatusKind.ToString(CultureInfo.InvariantCulture) & " ELSE " & ApprovedStatusKind.ToString(CultureInfo.InvariantCulture) & " END AS StatusKind " &
             "FROM TblFatora f JOIN TblSheet s ON s.SheetID=f.DocumentType LEFT JOIN TblTree t ON t.TreeID=f.TreeID " &
-            "WHERE" & SilaSalesWorkspaceDataService.BuildScopedDocumentFilter("f", "s", " AND f.DocumentDate>=@MyWorkFromDate", "s.DocumentType IN (" & typesText & ")") & " AND f.SaveUser=" & userNo.ToString(CultureInfo.InvariantCulture) & " " &
+            "WHERE" & VelratoSalesWorkspaceDataService.BuildScopedDocumentFilter("f", "s", " AND f.DocumentDate>=@MyWorkFromDate", "s.DocumentType IN (" & typesText & ")") & " AND f.SaveUser=" & userNo.ToString(CultureInfo.InvariantCulture) & " " &
             "ORDER BY CASE WHEN " & pendingCondition & " THEN 0 ELSE 1 END,f.DocumentDate DESC,f.FatoraID DESC"
     End Function
 
@@ -111,7 +111,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
           "CASE WHEN " & pendingCondition & " THEN N'" & ReceiptPendingStatusText & "' ELSE N'" & ReceiptApprovedStatusText & "' END AS StatusText, " &
           "CASE WHEN " & pendingCondition & " THEN " & PendingStatusKind.ToString(CultureInfo.InvariantCulture) & " ELSE " & ApprovedStatusKind.ToString(CultureInfo.InvariantCulture) & " END AS StatusKind " &
           "FROM TblEsal e JOIN TblSheet s ON s.SheetID=e.DocumentType LEFT JOIN TblTree t ON t.TreeID=" & ReceiptAccountIdExpression(types) & " " &
-          "WHERE" & SilaReceiptsWorkspaceDataService.BuildScopedDocumentFilter("e", "s", " AND e.DocumentDate>=@MyWorkFromDate", "s.DocumentType IN (" & typesText & ")") & " AND e.SaveUser=" & userNo.ToString(CultureInfo.InvariantCulture) & " " &
+          "WHERE" & VelratoReceiptsWorkspaceDataService.BuildScopedDocumentFilter("e", "s", " AND e.DocumentDate>=@MyWorkFromDate", "s.DocumentType IN (" & typesText & ")") & " AND e.SaveUser=" & userNo.ToString(CultureInfo.InvariantCulture) & " " &
           "ORDER BY CASE WHEN " & pendingCondition & " THEN 0 ELSE 1 END,e.DocumentDate DESC,e.EsalID DESC"
     End Function
 
@@ -127,13 +127,13 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
                 Where(Function(value) value > 0).
                 Distinct().
                 OrderBy(Function(value) value).
-                GroupBy(Function(value) SilaWorkspaceReceiptAnalyticsContract.PrimaryAccountColumn(
-                    SilaWorkspaceReceiptAnalyticsContract.ResolvePerspective(
+                GroupBy(Function(value) VelratoWorkspaceReceiptAnalyticsContract.PrimaryAccountColumn(
+                    VelratoWorkspaceReceiptAnalyticsContract.ResolvePerspective(
                         value,
                         VelratoWorkspaceReceiptAccountPerspective.Automatic))).
                 ToList())
         Dim primaryColumn As String =
-            SilaWorkspaceReceiptAnalyticsContract.PrimaryAccountColumn(
+            VelratoWorkspaceReceiptAnalyticsContract.PrimaryAccountColumn(
                 VelratoWorkspaceReceiptAccountPerspective.Automatic)
         Dim mappedGroups As List(Of IGrouping(Of String, Integer)) = (
             groups.
@@ -158,19 +158,19 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
         ' Amount is the sum of ma over the entry's scoped lines only. An entry whose scoped lines
         ' have no ma shows 0.
         Dim amountSelection As String = If(canViewAmounts,
-            " CAST(ISNULL((SELECT SUM(ISNULL(qd.ma,0)) FROM TblQaid qd WHERE qd.QaidID=n.QaidID AND " & SilaJournalsWorkspaceDataService.BuildScopedLinePredicate("qd") & "),0) AS decimal(38,3)) AS Amount,",
+            " CAST(ISNULL((SELECT SUM(ISNULL(qd.ma,0)) FROM TblQaid qd WHERE qd.QaidID=n.QaidID AND " & VelratoJournalsWorkspaceDataService.BuildScopedLinePredicate("qd") & "),0) AS decimal(38,3)) AS Amount,",
             String.Empty)
 
         Return "SELECT TOP(" & MaximumDocuments.ToString(CultureInfo.InvariantCulture) & ") " &
             "s.DocumentType AS DocumentType,n.QaidID AS DocumentID,n.DocumentType AS SheetID,n.DocumentID AS QaidMalyID, " &
             "COALESCE(NULLIF((SELECT TOP(1) dt.DocumentTypeName FROM TblDocumentType dt WHERE dt.DocumentType=s.DocumentType),N''),s.SheetName) AS DocumentTypeName, " &
             "ISNULL(CONVERT(nvarchar(50),n.DocumentNo),N'') AS DocumentNo,ISNULL(s.SheetName,N'') AS SheetName, " &
-            "ISNULL((SELECT TOP(1) ISNULL(NULLIF(t1.TreeName,N''),N'') FROM TblQaid q1 LEFT JOIN TblTree t1 ON t1.TreeID=q1.TreeID WHERE q1.QaidID=n.QaidID AND " & SilaJournalsWorkspaceDataService.BuildScopedLinePredicate("q1") & " AND ISNULL(q1.ma,0)>0 ORDER BY ISNULL(q1.ma,0) DESC,q1.IDNumber),N'') AS AccountName,n.DocumentDate," & LastSavedColumn("n") & amountSelection & " " &
+            "ISNULL((SELECT TOP(1) ISNULL(NULLIF(t1.TreeName,N''),N'') FROM TblQaid q1 LEFT JOIN TblTree t1 ON t1.TreeID=q1.TreeID WHERE q1.QaidID=n.QaidID AND " & VelratoJournalsWorkspaceDataService.BuildScopedLinePredicate("q1") & " AND ISNULL(q1.ma,0)>0 ORDER BY ISNULL(q1.ma,0) DESC,q1.IDNumber),N'') AS AccountName,n.DocumentDate," & LastSavedColumn("n") & amountSelection & " " &
             "CASE WHEN " & waitCondition & " THEN N'" & JournalPendingStatusText & "' ELSE N'" & JournalPostedStatusText & "' END AS StatusText, " &
             "CASE WHEN " & waitCondition & " THEN " & PendingStatusKind.ToString(CultureInfo.InvariantCulture) & " ELSE " & ApprovedStatusKind.ToString(CultureInfo.InvariantCulture) & " END AS StatusKind " &
             "FROM TblQaidNo n JOIN TblSheet s ON s.SheetID=n.DocumentType " &
-            "WHERE" & SilaJournalsWorkspaceDataService.BuildScopedHeaderFilter("n", "s", " AND n.DocumentDate>=@MyWorkFromDate") &
-            " AND EXISTS(SELECT 1 FROM TblQaid qx WHERE qx.QaidID=n.QaidID AND " & SilaJournalsWorkspaceDataService.BuildScopedLinePredicate("qx") & ")" &
+            "WHERE" & VelratoJournalsWorkspaceDataService.BuildScopedHeaderFilter("n", "s", " AND n.DocumentDate>=@MyWorkFromDate") &
+            " AND EXISTS(SELECT 1 FROM TblQaid qx WHERE qx.QaidID=n.QaidID AND " & VelratoJournalsWorkspaceDataService.BuildScopedLinePredicate("qx") & ")" &
             " AND n.SaveUser=" & userNo.ToString(CultureInfo.InvariantCulture) & " " &
             "ORDER BY CASE WHEN " & waitCondition & " THEN 0 ELSE 1 END,n.DocumentDate DESC,n.QaidID DESC"
     End Function
@@ -259,7 +259,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
             Where(Function(value) value > 0).
             Distinct().
             ToArray())
-        Dim userNo As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim userNo As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         ' No positive types or a negative user number returns an empty result without querying.
         ' User number 0 is still queried.
         If types.Length = 0 OrElse userNo < 0 Then
@@ -279,11 +279,11 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
            kpiContext.DocumentType > 0 AndAlso
            types.Contains(kpiContext.DocumentType) Then
             metricContext = CreateMetricsContext(kpiContext, canViewAmounts)
-            metricsSql = SilaSalesWorkspaceDataService.BuildWorkspaceMetricsQuery(metricContext)
+            metricsSql = VelratoSalesWorkspaceDataService.BuildWorkspaceMetricsQuery(metricContext)
         End If
 
         If metricsSql.Length = 0 Then
-            Dim documentsOnlySet As DataSet = Await SilaReadOnlyDataLoader.ExecuteParameterizedDataSetBatchAsync(
+            Dim documentsOnlySet As DataSet = Await VelratoReadOnlyDataLoader.ExecuteParameterizedDataSetBatchAsync(
                 {documentsSql},
                 {fromDate},
                 45,
@@ -294,11 +294,11 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
 
         ' Documents and invoice metrics execute together. If the metrics batch
         ' fails, fall back to documents-only instead of hiding useful rows.
-        Dim batchParameters As New List(Of SqlParameter)(SilaSalesWorkspaceDataService.WorkspaceMetricParameters(metricContext))
+        Dim batchParameters As New List(Of SqlParameter)(VelratoSalesWorkspaceDataService.WorkspaceMetricParameters(metricContext))
         batchParameters.Add(fromDate)
         Dim dataSet As DataSet
         Try
-            dataSet = Await SilaReadOnlyDataLoader.ExecuteParameterizedDataSetBatchAsync(
+            dataSet = Await VelratoReadOnlyDataLoader.ExecuteParameterizedDataSetBatchAsync(
                 {documentsSql, metricsSql},
                 batchParameters,
                 45,
@@ -310,7 +310,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
         End Try
 
         If dataSet Is Nothing Then
-            Dim fallbackSet As DataSet = Await SilaReadOnlyDataLoader.ExecuteParameterizedDataSetBatchAsync(
+            Dim fallbackSet As DataSet = Await VelratoReadOnlyDataLoader.ExecuteParameterizedDataSetBatchAsync(
                 {documentsSql},
                 {fromDate},
                 45,
@@ -325,7 +325,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
         ' set only when at least one tile survives selection.
         If metricsTable.Rows.Count > 0 Then
             result.Kpis = SelectKpis(
-                SilaSalesWorkspaceDataService.ReadWorkspaceMetrics(metricContext, metricsTable.Rows(0)),
+                VelratoSalesWorkspaceDataService.ReadWorkspaceMetrics(metricContext, metricsTable.Rows(0)),
                 metricContext,
                 canViewAmounts)
             If result.Kpis.Count > 0 Then
@@ -346,7 +346,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
             Where(Function(value) value > 0 AndAlso value <> 11 AndAlso value <> 1011).
             Distinct().
             ToArray())
-        Dim userNo As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim userNo As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         If types.Length = 0 OrElse userNo < 0 Then
             Return result
         End If
@@ -360,7 +360,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
            kpiContext.DocumentType > 0 AndAlso
            types.Contains(kpiContext.DocumentType) Then
             context = CreateMetricsContext(kpiContext, canViewAmounts)
-            metricsSql = SilaReceiptsWorkspaceDataService.BuildWorkspaceMetricsQuery(context)
+            metricsSql = VelratoReceiptsWorkspaceDataService.BuildWorkspaceMetricsQuery(context)
         End If
 
         If metricsSql.Length = 0 Then
@@ -372,8 +372,8 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
             result,
             documentsSql,
             metricsSql,
-            SilaReceiptsWorkspaceDataService.WorkspaceMetricParameters(context),
-            Function(row) SelectKpiSlots(SilaReceiptsWorkspaceDataService.ReadWorkspaceMetrics(context, row), ReceiptKpiSlots, canViewAmounts),
+            VelratoReceiptsWorkspaceDataService.WorkspaceMetricParameters(context),
+            Function(row) SelectKpiSlots(VelratoReceiptsWorkspaceDataService.ReadWorkspaceMetrics(context, row), ReceiptKpiSlots, canViewAmounts),
             context.DocumentType,
             cancellationToken).ConfigureAwait(False)
     End Function
@@ -384,7 +384,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
         cancellationToken As CancellationToken,
         Optional kpiContext As SilaWorkspaceDashboardContext = Nothing) As Task(Of VelratoWorkspaceMyWorkResult)
         Dim result As New VelratoWorkspaceMyWorkResult()
-        Dim userNo As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim userNo As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         If userNo < 0 Then
             Return result
         End If
@@ -397,7 +397,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
         ' is checked here.
         If includeKpis AndAlso kpiContext IsNot Nothing AndAlso kpiContext.DocumentType = 11 Then
             context = CreateMetricsContext(kpiContext, canViewAmounts)
-            metricsSql = SilaJournalsWorkspaceDataService.BuildWorkspaceMetricsQuery(context)
+            metricsSql = VelratoJournalsWorkspaceDataService.BuildWorkspaceMetricsQuery(context)
         End If
 
         If metricsSql.Length = 0 Then
@@ -408,8 +408,8 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
             result,
             documentsSql,
             metricsSql,
-            SilaJournalsWorkspaceDataService.WorkspaceMetricParameters(context),
-            Function(row) SelectKpiSlots(SilaJournalsWorkspaceDataService.ReadWorkspaceMetrics(context, row), JournalKpiSlots, canViewAmounts),
+            VelratoJournalsWorkspaceDataService.WorkspaceMetricParameters(context),
+            Function(row) SelectKpiSlots(VelratoJournalsWorkspaceDataService.ReadWorkspaceMetrics(context, row), JournalKpiSlots, canViewAmounts),
             context.DocumentType,
             cancellationToken).ConfigureAwait(False)
     End Function
@@ -438,7 +438,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
                 If(metricParameters, Enumerable.Empty(Of SqlParameter)()))
             batchParameters.Add(fromDate)
             Try
-                dataSet = Await SilaReadOnlyDataLoader.ExecuteParameterizedDataSetBatchAsync(
+                dataSet = Await VelratoReadOnlyDataLoader.ExecuteParameterizedDataSetBatchAsync(
                     {documentsSql, metricsSql},
                     batchParameters,
                     45,
@@ -456,7 +456,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
             Dim fallbackFromDate As New SqlParameter("@MyWorkFromDate", SqlDbType.DateTime) With {
                 .Value = Date.Today.AddDays(-DocumentWindowDays)
             }
-            dataSet = Await SilaReadOnlyDataLoader.ExecuteParameterizedDataSetBatchAsync(
+            dataSet = Await VelratoReadOnlyDataLoader.ExecuteParameterizedDataSetBatchAsync(
                 {documentsSql},
                 {fallbackFromDate},
                 45,

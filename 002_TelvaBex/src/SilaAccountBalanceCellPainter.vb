@@ -64,7 +64,7 @@ Friend NotInheritable Class SilaAccountBalanceCellPainter
             Return False
         End If
 
-        Dim fallbackBack As Color = If(appearance.BackColor.IsEmpty, SilaWorkspaceThemeHelper.WindowColor, appearance.BackColor)
+        Dim fallbackBack As Color = If(appearance.BackColor.IsEmpty, VelratoWorkspaceThemeHelper.WindowColor, appearance.BackColor)
         Dim previousHint As TextRenderingHint = cache.Graphics.TextRenderingHint
         cache.Graphics.TextRenderingHint = TextRenderingHint.ClearTypeGridFit
 
@@ -84,10 +84,10 @@ Friend NotInheritable Class SilaAccountBalanceCellPainter
 
                 ' 0.5882353 is 150/255, the same strength as the alpha 150 used for the
                 ' single-line tint.
-                Dim fill As Color = SilaWorkspaceThemeHelper.Blend(fallbackBack, BalanceAccent(line.Amount), 0.5882353F)
+                Dim fill As Color = VelratoWorkspaceThemeHelper.Blend(fallbackBack, BalanceAccent(line.Amount), 0.5882353F)
                 cache.FillRectangle(fill, lineRect)
 
-                Dim foreColor As Color = SilaWorkspaceThemeHelper.GetTextColor(fill)
+                Dim foreColor As Color = VelratoWorkspaceThemeHelper.GetTextColor(fill)
                 ' Invariant culture with three decimals, so 1234.5 always shows as "1,234.500"
                 ' whatever the user culture.
                 Dim text As String = line.Amount.ToString("n3", System.Globalization.CultureInfo.InvariantCulture) & " " & line.CurrencyName
@@ -105,7 +105,7 @@ Friend NotInheritable Class SilaAccountBalanceCellPainter
         appearance.BackColor = Color.FromArgb(150, BalanceAccent(amount))
         appearance.Options.UseBackColor = True
 
-        SilaWorkspaceThemeHelper.ApplySemanticAppearance(appearance)
+        VelratoWorkspaceThemeHelper.ApplySemanticAppearance(appearance)
     End Sub
 
     Private Shared Function BalanceAccent(amount As Decimal) As Color

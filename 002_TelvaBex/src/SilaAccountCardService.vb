@@ -182,7 +182,7 @@ Public NotInheritable Class SilaAccountCardService
         If Not canDelete Then Throw New UnauthorizedAccessException(MissingPermission)
         If treeID <= 0 Then Throw New ArgumentException(MissingAccount)
         ' A non-empty reason means the account was refused and not deleted.
-        Dim reason = SilaTreeDeletionService.DeleteUnusedAccount(connectionString, treeID)
+        Dim reason = VelratoTreeDeletionService.DeleteUnusedAccount(connectionString, treeID)
         If Not String.IsNullOrWhiteSpace(reason) Then Throw New InvalidOperationException(reason)
         SilaAccountClassService.ClearCache()
     End Sub
@@ -493,7 +493,7 @@ Public NotInheritable Class SilaAccountCardService
             command.Parameters.Add("@to", SqlDbType.BigInt).Value = toTreeID
             command.Parameters.Add("@branchMessage", SqlDbType.NVarChar, 2048).Value = BranchMovement
             command.Parameters.Add("@linkedMovement", SqlDbType.NVarChar, -1).Value = _
-                SilaPartyLinkService.MoveLeafSql(fromTreeID, toTreeID)
+                VelratoPartyLinkService.MoveLeafSql(fromTreeID, toTreeID)
             ' Moving postings can touch many rows, so this batch gets 60 seconds.
             command.CommandTimeout = 60
             command.ExecuteNonQuery()

@@ -102,9 +102,9 @@ Public NotInheritable Class SilaWorkspaceModuleDashboardProviderFactory
             Case "FIXEDASSETS"
                 Return New FendaTraedAssetsWorkspaceDashboardProvider()
             Case "ACCOUNTCARDS"
-                Return New SilaAccountCardsWorkspaceDashboardProvider()
+                Return New VelratoAccountCardsWorkspaceDashboardProvider()
             Case "ROOMS"
-                Return New SilaRoomsWorkspaceDashboardProvider()
+                Return New VelratoRoomsWorkspaceDashboardProvider()
             Case "HOSPITAL.MANAGEMENT", "HOSPITAL.RECEPTION", "HOSPITAL.CLINICS", "HOSPITAL.INPATIENT", "HOSPITAL.MOVEMENT"
                 ' The hospital provider gets the key as configured, not the trimmed, upper-cased
                 ' form used for matching.

@@ -57,7 +57,7 @@ Public NotInheritable Class SilaAccountClassService
                         .TreeType = Convert.ToString(r("TreeType"), CultureInfo.InvariantCulture).Trim(),
                         .IsMa = ToLong(r("IsMa")) <> 0,
                         .IsDa = ToLong(r("IsDa")) <> 0,
-                        .StoredClass = SilaAccountClassifier.Normalize(Convert.ToString(r("AccountClass"), CultureInfo.InvariantCulture)),
+                        .StoredClass = VelratoAccountClassifier.Normalize(Convert.ToString(r("AccountClass"), CultureInfo.InvariantCulture)),
                         .StoredManual = ToLong(r("AccountClassManual")) <> 0
                     }
                     request.Accounts.Add(input)
@@ -74,7 +74,7 @@ Public NotInheritable Class SilaAccountClassService
         AddSheetAnchors(connection, request)
         AddFinancialMapAnchors(connection, request, names)
         AddSubLedgerAnchors(connection, request)
-        Dim results = SilaAccountClassifier.Classify(request)
+        Dim results = VelratoAccountClassifier.Classify(request)
         For Each row In rows
             Dim s As SilaAccountClassSuggestion = Nothing
             If results.TryGetValue(row.TreeID, s) Then
@@ -115,7 +115,7 @@ Public NotInheritable Class SilaAccountClassService
     End Function
 
     Private Shared Sub AddStaticAnchors(connection As SqlConnection, request As SilaAccountClassRequest)
-        Dim mapping = SilaAccountClassifier.StaticRootCodes
+        Dim mapping = VelratoAccountClassifier.StaticRootCodes
 
         ' Use the latest row currently present.
         Dim columns = ExistingColumns(connection, "TblTreeStatic", mapping.Keys)
@@ -137,7 +137,7 @@ Public NotInheritable Class SilaAccountClassService
     End Sub
 
     Private Shared Sub AddSheetAnchors(connection As SqlConnection, request As SilaAccountClassRequest)
-        Dim mapping = SilaAccountClassifier.SheetRootCodes
+        Dim mapping = VelratoAccountClassifier.SheetRootCodes
         Dim columns = ExistingColumns(connection, "TblSheet", mapping.Keys)
         If columns.Count = 0 Then Return
 
@@ -166,7 +166,7 @@ Public NotInheritable Class SilaAccountClassService
                     Dim name As String = ""
                     ' An account not in the loaded tree is classified with an empty name.
                     names.TryGetValue(treeId, name)
-                    Dim code = SilaAccountClassifier.FinancialMapCode(Convert.ToString(r("PositionCode"), CultureInfo.InvariantCulture), Convert.ToString(r("PerformanceCode"), CultureInfo.InvariantCulture), name)
+                    Dim code = VelratoAccountClassifier.FinancialMapCode(Convert.ToString(r("PositionCode"), CultureInfo.InvariantCulture), Convert.ToString(r("PerformanceCode"), CultureInfo.InvariantCulture), name)
                     If code.Length = 0 Then Continue While
                     request.Anchors.Add(New SilaAccountClassAnchor With {.TreeID = treeId, .Code = code, .Source = SilaAccountClassSource.FinancialMap})
                 End While
@@ -181,7 +181,7 @@ Public NotInheritable Class SilaAccountClassService
                 If r.FieldCount = 0 Then Return
                 While r.Read()
                     Dim partyType = Convert.ToString(r("PartyType"), CultureInfo.InvariantCulture)
-                    Dim code = SilaAccountClassifier.SubLedgerCode(partyType)
+                    Dim code = VelratoAccountClassifier.SubLedgerCode(partyType)
                     ' Built-in party types take precedence. Otherwise a custom type whose code
                     ' matches case-insensitively supplies the class.
                     If code.Length = 0 Then
@@ -230,7 +230,7 @@ Public NotInheritable Class SilaAccountClassService
                     Dim values As New Text.StringBuilder
                     For Each row In chunk
                         If values.Length > 0 Then values.Append(","c)
-                        Dim code = SilaAccountClassifier.Normalize(row.SuggestedClass)
+                        Dim code = VelratoAccountClassifier.Normalize(row.SuggestedClass)
                         ' The code is normalized and its quotes are doubled because it is inlined
                         ' into the SQL text.
                         values.Append("(").Append(row.TreeID.ToString(CultureInfo.InvariantCulture)).Append(",").Append(If(code.Length = 0, "NULL", "N'" & code.Replace("'", "''") & "'")).Append(")")
@@ -253,7 +253,7 @@ Public NotInheritable Class SilaAccountClassService
 
     Public Shared Function SaveManual(cs As String, treeId As Long, code As String, user As Long) As Boolean
         If treeId <= 0 Then Return False
-        Dim normalized = SilaAccountClassifier.Normalize(code)
+        Dim normalized = VelratoAccountClassifier.Normalize(code)
         ' Blank input clears the class and the manual flag. A non-blank code that normalizes to
         ' empty is rejected.
         If Not String.IsNullOrWhiteSpace(code) AndAlso normalized.Length = 0 Then Throw New ArgumentException("تصنيف غير معروف.")
@@ -285,7 +285,7 @@ Public NotInheritable Class SilaAccountClassService
         Dim cs As String
         Try
             ' If the connection string cannot be resolved, the class is empty.
-            cs = SilaFinancialStatementsSchemaService.ResolveConnectionString("")
+            cs = VelratoFinancialStatementsSchemaService.ResolveConnectionString("")
         Catch
             Return ""
         End Try
@@ -319,7 +319,7 @@ Public NotInheritable Class SilaAccountClassService
                     Using cmd As New SqlCommand(";WITH Chain AS (SELECT TreeID,TreeParentID,AccountClass,0 Depth FROM dbo.TblTree WHERE TreeID=@id UNION ALL SELECT p.TreeID,p.TreeParentID,p.AccountClass,c.Depth+1 FROM dbo.TblTree p JOIN Chain c ON p.TreeID=c.TreeParentID WHERE c.Depth<12 AND ISNULL(c.TreeParentID,0)>0) SELECT TOP(1) AccountClass FROM Chain WHERE ISNULL(AccountClass,N'')<>N'' ORDER BY Depth OPTION(MAXRECURSION 12)", c)
                         cmd.Parameters.Add("@id", SqlDbType.BigInt).Value = treeId
                         Dim value = cmd.ExecuteScalar()
-                        If value IsNot Nothing AndAlso Not IsDBNull(value) Then result = SilaAccountClassifier.Normalize(Convert.ToString(value, CultureInfo.InvariantCulture))
+                        If value IsNot Nothing AndAlso Not IsDBNull(value) Then result = VelratoAccountClassifier.Normalize(Convert.ToString(value, CultureInfo.InvariantCulture))
                     End Using
                 End If
                 ' With no stored class anywhere up the chain, it falls back to the computed
@@ -358,7 +358,7 @@ Public NotInheritable Class SilaAccountClassService
     End Function
 
     Public Shared Function IsProfitAndLossAccount(treeId As Long) As Boolean
-        Return SilaAccountClassifier.IsProfitAndLoss(ResolveClass(treeId))
+        Return VelratoAccountClassifier.IsProfitAndLoss(ResolveClass(treeId))
     End Function
 
     Private Shared Function ToLong(value As Object) As Long

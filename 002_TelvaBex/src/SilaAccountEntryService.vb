@@ -100,7 +100,7 @@ ORDER BY Score DESC, t.TreeNum, t.TreeName",
         Dim group As String = CleanText(groupHint)
         ' Arabic normalization and lower-casing happen before the Contains checks, so spelling
         ' variants of the same word hit the same branch.
-        Dim normalized As String = SilaCanonicalTerms.NormalizeArabic(name & " " & group).ToLowerInvariant()
+        Dim normalized As String = VelratoCanonicalTerms.NormalizeArabic(name & " " & group).ToLowerInvariant()
         Dim hints As New List(Of String)()
 
         ' Vehicle terms are checked first and also make the request an asset request. Only one
@@ -341,7 +341,7 @@ ORDER BY Score DESC, t.TreeNum, t.TreeName"
 
         ' Taken before the duplicate lookup and numbering, so both run after it within this
         ' transaction.
-        SilaTreeImportProfile.AcquireNumberingLock(c, tx)
+        VelratoTreeImportProfile.AcquireNumberingLock(c, tx)
         Dim existing = FindExactAccount(c, tx, name, draft.ParentTreeId)
         If existing IsNot Nothing AndAlso existing.TreeId > 0 Then Return existing
 
@@ -364,16 +364,16 @@ ORDER BY Score DESC, t.TreeNum, t.TreeName"
         Dim level As Long = Math.Max(0, parent.TreeLevel) + 1L
         If level >= 10 Then Throw New SilaWebRejection("WEB_ACCOUNT_LEVEL_LIMIT", "account_kind")
 
-        Dim numberResult = SilaTreeImportProfile.NextNumberFor(c, tx, parent.TreeId, parent.TreeNum, draft.NumberingMode)
+        Dim numberResult = VelratoTreeImportProfile.NextNumberFor(c, tx, parent.TreeId, parent.TreeNum, draft.NumberingMode)
         ' A number that is malformed or already used anywhere in TblTree is rejected rather than
         ' retried.
-        If Not SilaTreeImportProfile.IsValidNumber(numberResult.TreeNum) OrElse
-                SilaTreeImportProfile.NumberExists(c, tx, numberResult.TreeNum) Then
+        If Not VelratoTreeImportProfile.IsValidNumber(numberResult.TreeNum) OrElse
+                VelratoTreeImportProfile.NumberExists(c, tx, numberResult.TreeNum) Then
             Throw New SilaWebRejection("WEB_ACCOUNT_NUMBER_CONFLICT", "account_kind")
         End If
 
-        Dim existingColumns = SilaTreeImportProfile.ExistingColumns(c, tx)
-        Dim treeId = SilaTreeImportProfile.InsertAccountCore(c, tx, existingColumns, parent.TreeId,
+        Dim existingColumns = VelratoTreeImportProfile.ExistingColumns(c, tx)
+        Dim treeId = VelratoTreeImportProfile.InsertAccountCore(c, tx, existingColumns, parent.TreeId,
                                                              level, numberResult, name,
                                                              parent.TreeType, draft.CurrencyId, userNo,
                                                              Nothing, draft.CostCenterId)

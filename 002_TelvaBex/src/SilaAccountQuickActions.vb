@@ -460,12 +460,12 @@ Public NotInheritable Class SilaAccountQuickActions
                 Case KeyVoucher
                     ' The voucher needs its license module plus the session's
                     ' Access and Create rights.
-                    If Not SilaModuleAccessService.PermissionLicenseAllowed(KeyVoucher, False) Then Return False
+                    If Not VelratoModuleAccessService.PermissionLicenseAllowed(KeyVoucher, False) Then Return False
                     Dim rights As SilaFinancialTxnRights = SilaFinancialTxnRights.FromCurrentSession()
                     Return rights.Access AndAlso rights.Create
                 Case KeyPartyCard
                     Return SilaSubLedgerDisplay.IsEnabledCached() AndAlso
-                            SilaModuleAccessService.ScopeAvailable("AccountCards") AndAlso
+                            VelratoModuleAccessService.ScopeAvailable("AccountCards") AndAlso
                             SilaPermissionEvaluator.CanExecuteLegacyField(KeyPartyCard, False)
                 Case KeyCopy
                     Return True
@@ -556,7 +556,7 @@ Public NotInheritable Class SilaAccountQuickActions
         Dim frm As New FrmEsal() With {.FormType_Number = formType, .TempTreeID = ctx.TreeID}
         frm.Text = ""
         If ctx.Owner IsNot Nothing Then
-            SilaFormPlacement.CenterOnOwner(frm, ctx.Owner, False)
+            VelratoFormPlacement.CenterOnOwner(frm, ctx.Owner, False)
             frm.Show(ctx.Owner)
         Else
             frm.Show()
@@ -713,12 +713,12 @@ Public NotInheritable Class SilaAccountQuickActions
         If ctx Is Nothing OrElse ctx.TreeID <= 0 Then Return
         ' The connection string names the company in force at this read;
         ' the capture below pins the rest of the read's circumstances.
-        Dim connection As String = SilaReadOnlyDataLoader.CaptureCompanySource()
+        Dim connection As String = VelratoReadOnlyDataLoader.CaptureCompanySource()
         ' Capture the user, branch and permission source in force at this
         ' read; it must be the same when the result returns.
-        Dim userNumber As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim userNumber As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         Dim branchNumber As Long = TelvaBexModule.CurrentBranchID
-        Dim permissionIdentity As String = SilaWorkspaceAuthorizationService.CurrentPermissionIdentity()
+        Dim permissionIdentity As String = VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity()
         Dim treeID As Long = ctx.TreeID
         Dim accountName As String = ctx.TreeName
         Try
@@ -726,10 +726,10 @@ Public NotInheritable Class SilaAccountQuickActions
             ' identity and company are compared after it. Any change, or a disposed owner, drops
             ' the result without a message.
             Using dt As DataTable = Await BalanceLinesAsync(connection, treeID, CLng(TelvaBexModule.SysCurrID))
-                If userNumber <> SilaWorkspaceAuthorizationService.CurrentUserNumber() _
+                If userNumber <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() _
                      OrElse branchNumber <> TelvaBexModule.CurrentBranchID _
-                     OrElse Not permissionIdentity = SilaWorkspaceAuthorizationService.CurrentPermissionIdentity() _
-                     OrElse Not String.Equals(connection, SilaReadOnlyDataLoader.CaptureCompanySource(), StringComparison.Ordinal) _
+                     OrElse Not permissionIdentity = VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity() _
+                     OrElse Not String.Equals(connection, VelratoReadOnlyDataLoader.CaptureCompanySource(), StringComparison.Ordinal) _
                      OrElse (ctx.Owner IsNot Nothing AndAlso (ctx.Owner.IsDisposed OrElse ctx.Owner.Disposing)) Then Return
                 Dim sb As New System.Text.StringBuilder()
                 ' Nothing means no balance in the current scope. An empty table means no posted
@@ -760,7 +760,7 @@ Public NotInheritable Class SilaAccountQuickActions
             End Using
         Catch ex As Exception
             ' Failures are recorded, not shown.
-            SilaFailureDiagnostics.Capture(ex, "AccountQuickActions.ScopedBalance", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "AccountQuickActions.ScopedBalance", "", Nothing)
         End Try
     End Sub
 

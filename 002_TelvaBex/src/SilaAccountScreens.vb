@@ -12,7 +12,7 @@ Friend NotInheritable Class SilaAccountScreens
 
     Friend Shared Sub OpenLegacyForSupport(owner As Form)
         ' Only user number 0 gets this window. For any other user the call does nothing.
-        If SilaWorkspaceAuthorizationService.CurrentUserNumber = 0 Then
+        If VelratoWorkspaceAuthorizationService.CurrentUserNumber = 0 Then
             Using Win As New FrmTree
                 Win.ShowDialog(owner)
             End Using

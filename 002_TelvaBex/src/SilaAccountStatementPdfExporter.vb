@@ -18,12 +18,12 @@ Public NotInheritable Class SilaAccountStatementPdfExporter
             Return Nothing
         End If
 
-        Dim scope As SilaCapturedReportReadScope
+        Dim scope As VelratoCapturedReportReadScope
         Dim formats As VelratoNumberFormat.Snapshot
         Try
             ' The read scope is captured on the calling thread and entered on the worker
             ' thread around ExportCore. If capture fails, nothing is exported.
-            scope = SilaCapturedReportReadScope.CaptureSource(SilaSqlExecutor.GetConnectionString())
+            scope = VelratoCapturedReportReadScope.CaptureSource(SilaSqlExecutor.GetConnectionString())
             formats = scope.Formats
         Catch
             Return Nothing
@@ -460,8 +460,8 @@ Public NotInheritable Class SilaAccountStatementPdfExporter
 
         ' Spaces are removed after normalisation, so "رصيد سابق" matches in the type or note
         ' column however it is spaced.
-        Dim typeText As String = SilaCanonicalTerms.NormalizeArabic(ReadText(row, "DocumentTypeName")).Replace(" ", "")
-        Dim noteText As String = SilaCanonicalTerms.NormalizeArabic(ReadText(row, "Note")).Replace(" ", "")
+        Dim typeText As String = VelratoCanonicalTerms.NormalizeArabic(ReadText(row, "DocumentTypeName")).Replace(" ", "")
+        Dim noteText As String = VelratoCanonicalTerms.NormalizeArabic(ReadText(row, "Note")).Replace(" ", "")
         Return typeText.Contains("رصيدسابق") OrElse noteText.Contains("رصيدسابق")
     End Function
 
@@ -624,8 +624,8 @@ Public NotInheritable Class SilaAccountStatementPdfExporter
 
     Private Shared Function SafeSystemCurrencyName() As String
         ' When a read scope is current, its currency name is used instead of the module value.
-        If SilaCapturedReportReadScope.Current IsNot Nothing Then
-            Return SilaCapturedReportReadScope.Current.SystemCurrencyName
+        If VelratoCapturedReportReadScope.Current IsNot Nothing Then
+            Return VelratoCapturedReportReadScope.Current.SystemCurrencyName
         End If
         Try
             Return Convert.ToString(TelvaBexModule.SysCurrName, Globalization.CultureInfo.InvariantCulture).Trim()

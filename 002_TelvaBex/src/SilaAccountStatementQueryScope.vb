@@ -61,12 +61,12 @@ Public NotInheritable Class SilaAccountStatementQueryScope
         ' Returns an empty string when there is no connection; a change in any part yields a
         ' different string.
         If OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing Then Return ""
-        Dim userID As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim userID As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         Dim company As String = OBJ.SQLconn.ConnectionString
         Return company & "|" & userID.ToString(System.Globalization.CultureInfo.InvariantCulture) & "|" &
                CurrentBranchID.ToString(System.Globalization.CultureInfo.InvariantCulture) & "|" &
-               SilaWorkspaceAuthorizationService.CurrentPermissionIdentity() & "|" &
-               SilaWorkspaceAuthorizationService.CurrentScopeIdentity() & "|" &
+               VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity() & "|" &
+               VelratoWorkspaceAuthorizationService.CurrentScopeIdentity() & "|" &
                SilaPermissionEvaluator.GenerationForReader(company, userID)
     End Function
 
@@ -212,7 +212,7 @@ Public NotInheritable Class SilaAccountStatementQueryScope
                                     If statements.Tables.Count <> 2 OrElse statements.Tables(0).Rows.Count <> 1 Then Return result
                                     Dim completed As New SilaAccountStatementCompleteTotals With {
                                         .IsComplete = True,
-                                        .Amount = SilaNumberOutputOnly.DecimalField(statements.Tables(0).Rows(0), "__Number_TreeMelsavel"),
+                                        .Amount = VelratoNumberOutputOnly.DecimalField(statements.Tables(0).Rows(0), "__Number_TreeMelsavel"),
                                         .Currencies = statements.Tables(1).Copy()}
                                     transaction.Commit()
                                     Return completed

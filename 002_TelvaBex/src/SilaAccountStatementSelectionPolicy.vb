@@ -25,7 +25,7 @@ Public NotInheritable Class SilaAccountStatementSelectionPolicy
     End Function
 
     Public Shared Function CanChooseGeneralForCurrentUser() As Boolean
-        Dim userNo = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim userNo = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         ' A negative number means no user and denies. User number 0 is allowed without further
         ' checks.
         If userNo < 0 Then Return False
@@ -77,7 +77,7 @@ Public NotInheritable Class SilaAccountStatementSelectionPolicy
     End Function
 
     Private Shared Function SessionStillCurrent(userNo As Long, connectionString As String) As Boolean
-        Return userNo = SilaWorkspaceAuthorizationService.CurrentUserNumber() AndAlso
+        Return userNo = VelratoWorkspaceAuthorizationService.CurrentUserNumber() AndAlso
                OBJ.SQLconn IsNot Nothing AndAlso String.Equals(connectionString, OBJ.SQLconn.ConnectionString, StringComparison.Ordinal)
     End Function
 

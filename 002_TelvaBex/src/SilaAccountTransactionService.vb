@@ -179,7 +179,7 @@ Friend NotInheritable Class SilaAccountTransactionService
             "WHERE ISNULL(s.Del,0)<>1 AND s.DocumentType IN (" &
             String.Join(",", wanted.Select(Function(k) k.ToString(CultureInfo.InvariantCulture))) & ") ")
         If sessionBranchId > 0 AndAlso hasBranch Then
-            sb.Append(SilaBranchScope.BookCondition("s.BranchID").TrimStart())
+            sb.Append(VelratoBranchScope.BookCondition("s.BranchID").TrimStart())
         End If
         ' A user number of 0 skips the group filter and returns every book that passes the other
         ' conditions.
@@ -191,8 +191,8 @@ Friend NotInheritable Class SilaAccountTransactionService
         ' The branch order key is added only with a session branch, a BranchID column, and a key
         ' other than "0".
         If sessionBranchId > 0 AndAlso hasBranch AndAlso
-           SilaBranchScope.BookOrderKey("s.BranchID") <> "0" Then
-            sb.Append(SilaBranchScope.BookOrderKey("s.BranchID")).Append(", ")
+           VelratoBranchScope.BookOrderKey("s.BranchID") <> "0" Then
+            sb.Append(VelratoBranchScope.BookOrderKey("s.BranchID")).Append(", ")
         End If
         sb.Append(SilaDocumentTypeNames.DisplayOrderSql("s.DocumentType")).Append(", s.SheetID")
         ' @b and @u are always supplied, even when the text does not use them.
@@ -219,7 +219,7 @@ Friend NotInheritable Class SilaAccountTransactionService
     ''' </summary>
     Friend Shared Function NaturalSideOf(accountClass As String, accountName As String) As Integer
         ' مفردات الحساب المقابل في الاسم تنفي الاستدلال.
-        For Each word In SilaAccountClassifier.NormalizeText(accountName) _
+        For Each word In VelratoAccountClassifier.NormalizeText(accountName) _
             .Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
             ' Names are normalized and split on spaces, and a contra word anywhere in the name
             ' gives 0 whatever the class says.
@@ -506,7 +506,7 @@ Friend NotInheritable Class SilaAccountTransactionService
         ' الشركة التي تفرض المشروع: يلزم في حسابات الإيرادات والمصروفات.
         If payload.ProjectID <= 0 AndAlso CompanyFlag(c, tx, "UseProjects") AndAlso CompanyFlag(c, tx, "EnterProject") Then
             For Each side In {debit, credit}
-                If SilaAccountClassifier.IsProfitAndLoss(side.AccountClass) _
+                If VelratoAccountClassifier.IsProfitAndLoss(side.AccountClass) _
                     Then Return Refuse("PROJECT", "«" & side.Name & "» من الإيرادات أو المصروفات ويلزمه مشروع في هذه الشركة.")
             Next
         End If

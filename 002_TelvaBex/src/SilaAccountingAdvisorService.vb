@@ -26,7 +26,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
         Dim rawInput As String = If(userText, "").Trim()
         If rawInput = "" Then Return False
 
-        Dim normalizedInput As String = SilaCanonicalTerms.NormalizeArabic(rawInput).ToLowerInvariant()
+        Dim normalizedInput As String = VelratoCanonicalTerms.NormalizeArabic(rawInput).ToLowerInvariant()
         Dim pendingResult As SilaProcessResult = Nothing
         ' A reply to a pending scenario is checked before anything else, so a follow-up such as a
         ' bare amount or account name continues that scenario instead of being read as a new
@@ -61,7 +61,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
                 Return True
             End If
 
-            result = SilaJournalEntryService.StartAdvisorDraft(chatId, scenarioProposal.Draft, scenarioProposal.AdviceText, scenarioProposal.AdviceOnly, logContext)
+            result = VelratoJournalEntryService.StartAdvisorDraft(chatId, scenarioProposal.Draft, scenarioProposal.AdviceText, scenarioProposal.AdviceOnly, logContext)
             Return True
         End If
 
@@ -100,7 +100,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
             Return True
         End If
 
-        result = SilaJournalEntryService.StartAdvisorDraft(chatId, proposal.Draft, proposal.AdviceText, proposal.AdviceOnly, logContext)
+        result = VelratoJournalEntryService.StartAdvisorDraft(chatId, proposal.Draft, proposal.AdviceText, proposal.AdviceOnly, logContext)
         Return True
     End Function
 
@@ -587,7 +587,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
         ' The note appears only when an account was auto-chosen and its normalised name does not
         ' contain the requested expense name.
         If expenseName <> "مصروف" AndAlso Not String.IsNullOrWhiteSpace(debitLine.AccountName) AndAlso
-           Not SilaCanonicalTerms.NormalizeArabic(debitLine.AccountName).Contains(SilaCanonicalTerms.NormalizeArabic(expenseName)) Then
+           Not VelratoCanonicalTerms.NormalizeArabic(debitLine.AccountName).Contains(VelratoCanonicalTerms.NormalizeArabic(expenseName)) Then
             explanation.AppendLine("لا يوجد في دليل حساباتك حساب باسم «" & expenseName & "»، فاقترحت أقرب حساب مصروف: «" & debitLine.AccountName & "». غيّره بزر «تعديل القيد» إن لم يكن مناسبًا.")
         End If
         If amount <= 0D Then
@@ -793,7 +793,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
         End If
         Dim paymentAccountMissing As Boolean = False
         If paymentText = "" Then
-            Dim normalizedText As String = SilaCanonicalTerms.NormalizeArabic(text)
+            Dim normalizedText As String = VelratoCanonicalTerms.NormalizeArabic(text)
             If ContainsAny(normalizedText, New String() {"مصرف", "بنك"}) Then
                 paymentText = "مصرف"
             ElseIf ContainsAny(normalizedText, New String() {"نقد", "الخزينة", "خزينة"}) Then
@@ -1039,7 +1039,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
             If normalizedName = normalizedTerm OrElse normalizedCode = normalizedTerm Then score = Math.Max(score, 100D)
             If normalizedName.StartsWith(normalizedTerm) Then score = Math.Max(score, 90D)
             If normalizedName.Contains(normalizedTerm) Then score = Math.Max(score, 82D)
-            score = Math.Max(score, SilaCanonicalTerms.SimilarityScore(normalizedTerm, normalizedName) * 90D)
+            score = Math.Max(score, VelratoCanonicalTerms.SimilarityScore(normalizedTerm, normalizedName) * 90D)
         Next
 
         Dim allLevels As String = NormalizeForMatch(
@@ -1258,7 +1258,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
     ''' when no number word is found.
     ''' </summary>
     Private Shared Function ParseArabicNumberWords(text As String) As Decimal
-        Dim normalized As String = SilaCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
+        Dim normalized As String = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
         ' Compound five-hundred forms are split into two tokens so the loop can see the hundred
         ' multiplier.
         normalized = normalized.Replace("خمسمائة", "خمسة مئة").Replace("خمسماية", "خمسة مئة").Replace("الف", "ألف")
@@ -1383,9 +1383,9 @@ Public NotInheritable Class SilaAccountingAdvisorService
             If vehicleType <> "" Then Return vehicleType
         End If
 
-        If ContainsAny(SilaCanonicalTerms.NormalizeArabic(normalizedText), New String() {"سيارة", "سياره"}) Then Return "سيارة"
-        If ContainsAny(SilaCanonicalTerms.NormalizeArabic(normalizedText), New String() {"مبنى", "مبني"}) Then Return "مبنى"
-        If ContainsAny(SilaCanonicalTerms.NormalizeArabic(normalizedText), New String() {"معدات", "جهاز", "اجهزة", "أجهزة"}) Then Return "معدات"
+        If ContainsAny(VelratoCanonicalTerms.NormalizeArabic(normalizedText), New String() {"سيارة", "سياره"}) Then Return "سيارة"
+        If ContainsAny(VelratoCanonicalTerms.NormalizeArabic(normalizedText), New String() {"مبنى", "مبني"}) Then Return "مبنى"
+        If ContainsAny(VelratoCanonicalTerms.NormalizeArabic(normalizedText), New String() {"معدات", "جهاز", "اجهزة", "أجهزة"}) Then Return "معدات"
         Return ""
     End Function
 
@@ -1411,7 +1411,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
            Not String.Equals(name, "أصل جديد", StringComparison.OrdinalIgnoreCase) Then
             Return False
         End If
-        Dim normalizedText As String = SilaCanonicalTerms.NormalizeArabic(If(originalText, ""))
+        Dim normalizedText As String = VelratoCanonicalTerms.NormalizeArabic(If(originalText, ""))
         Return normalizedText.Contains("نقل") OrElse
                normalizedText.Contains("نوع") OrElse
                normalizedText.Contains("تيوتا") OrElse
@@ -1491,7 +1491,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
     ''' (including one spelling variant). Anything else gives "", and the caller drops that line.
     ''' </summary>
     Private Shared Function NormalizeAiSide(value As String) As String
-        Dim text As String = SilaCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant().Trim()
+        Dim text As String = VelratoCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant().Trim()
         If text = "debit" OrElse text.Contains("مدين") Then Return "debit"
         If text = "credit" OrElse text.Contains("دائن") OrElse text.Contains("داين") Then Return "credit"
         Return ""
@@ -1580,7 +1580,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
     End Function
 
     Private Shared Function NormalizeForMatch(value As String) As String
-        Return SilaCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant().Trim()
+        Return VelratoCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant().Trim()
     End Function
 
     ''' <summary>

@@ -25,11 +25,11 @@ Public NotInheritable Class SilaAccountingInsightService
         Dim cleanText As String = If(userText, "").Trim()
         If cleanText = "" Then Return False
 
-        If SilaInventoryMovementAnalyzer.TryResumePendingItemAnalysis(chatId, cleanText, logContext, result) Then
+        If VelratoInventoryMovementAnalyzer.TryResumePendingItemAnalysis(chatId, cleanText, logContext, result) Then
             Return True
         End If
 
-        If SilaInventoryAccountValueReconciliationAnalyzer.TryProcessMessage(chatId, cleanText, logContext, result) Then
+        If VelratoInventoryAccountValueReconciliationAnalyzer.TryProcessMessage(chatId, cleanText, logContext, result) Then
             Return True
         End If
 
@@ -51,7 +51,7 @@ Public NotInheritable Class SilaAccountingInsightService
 
         Dim analysis As SilaAccountingInsightAnalysisResult = Nothing
         Dim specificItemResult As SilaProcessResult = Nothing
-        If SilaInventoryMovementAnalyzer.TryAnalyzeSpecificItemRequest(chatId, cleanText, logContext, specificItemResult) Then
+        If VelratoInventoryMovementAnalyzer.TryAnalyzeSpecificItemRequest(chatId, cleanText, logContext, specificItemResult) Then
             result = specificItemResult
             Return True
         End If
@@ -70,7 +70,7 @@ Public NotInheritable Class SilaAccountingInsightService
         ' Inventory wording wins over risk wording. A message matching both goes to the
         ' inventory analyzer, and anything matching neither falls to the journal analyzer.
         If LooksLikeInventoryInsight(normalized) Then
-            analysis = SilaInventoryMovementAnalyzer.Analyze(cleanText, logContext)
+            analysis = VelratoInventoryMovementAnalyzer.Analyze(cleanText, logContext)
         ElseIf LooksLikeFinancialRiskInsight(normalized) Then
             analysis = SilaAccountRiskAnalyzer.Analyze(cleanText, logContext)
         Else
@@ -99,10 +99,10 @@ Public NotInheritable Class SilaAccountingInsightService
         If IsProtectedExistingReportRequest(normalized) Then Return False
         If IsExplicitExecutionRequest(normalized) Then Return False
         If IsActualInventoryCountRequest(normalized) Then Return False
-        If SilaInventoryMovementAnalyzer.LooksLikeSpecificItemAnalysis(normalized) Then Return True
+        If VelratoInventoryMovementAnalyzer.LooksLikeSpecificItemAnalysis(normalized) Then Return True
         If IsPlainMovementReportRequest(normalized) Then Return False
 
-        If SilaCanonicalTerms.ContainsAny(normalized, New String() {
+        If VelratoCanonicalTerms.ContainsAny(normalized, New String() {
            "قيود غير متوازنة", "قيد غير متوازن", "مدين بدون دائن",
            "دائن بدون مدين", "قيود بدون بيان", "قيد بدون بيان",
            "حسابات رئيسية", "حساب رئيسي", "رصيدها بالسالب", "رصيد بالسالب",
@@ -115,10 +115,10 @@ Public NotInheritable Class SilaAccountingInsightService
 
         ' A question or comparison word alone is not enough. It must appear together with an
         ' account, cash or inventory subject.
-        If SilaCanonicalTerms.ContainsAny(normalized, New String() {
+        If VelratoCanonicalTerms.ContainsAny(normalized, New String() {
            "لماذا", "سبب", "اسباب", "أسباب", "زاد", "زادت", "نقص", "ناقص",
            "عجز", "زيادة", "فرق", "فروقات", "طابق", "مطابقة", "يطابق", "قارن", "مقارنة"}) AndAlso
-           SilaCanonicalTerms.ContainsAny(normalized, New String() {
+           VelratoCanonicalTerms.ContainsAny(normalized, New String() {
            "حساب", "حسابات", "رصيد", "كشف حساب", "خزينة", "الخزينة", "الصندوق",
            "مخزون", "المخزون", "مخزن", "المخزن", "صنف", "اصناف", "أصناف", "جرد"}) Then
             Return True
@@ -126,13 +126,13 @@ Public NotInheritable Class SilaAccountingInsightService
 
         ' Without an analysis verb the message is declined. With one, it still needs a subject
         ' below.
-        If Not SilaCanonicalTerms.ContainsAny(normalized, New String() {
+        If Not VelratoCanonicalTerms.ContainsAny(normalized, New String() {
            "حلل", "تحليل", "راجع", "مراجعة", "اكتشف", "افحص", "فحص",
            "اخطاء", "أخطاء", "مخاطر", "مؤشر", "مؤشرات", "هل يوجد", "هل توجد"}) Then
             Return False
         End If
 
-        Return SilaCanonicalTerms.ContainsAny(normalized, New String() {
+        Return VelratoCanonicalTerms.ContainsAny(normalized, New String() {
            "قيود", "قيد", "حساب", "حسابات", "خزينة", "الخزينة", "الصندوق",
            "مخزون", "المخزون", "مخزن", "المخزن", "صنف", "اصناف", "أصناف",
            "تكلفة", "حركة"})
@@ -174,7 +174,7 @@ Public NotInheritable Class SilaAccountingInsightService
     Friend Shared Function Normalize(text As String) As String
         ' Digits are folded to Western form before Arabic normalization. ToLowerInvariant only
         ' affects Latin letters in the text.
-        Return SilaCanonicalTerms.NormalizeArabic(SilaCanonicalTerms.NormalizeDigitsToWestern(If(text, ""))).Trim().ToLowerInvariant()
+        Return VelratoCanonicalTerms.NormalizeArabic(VelratoCanonicalTerms.NormalizeDigitsToWestern(If(text, ""))).Trim().ToLowerInvariant()
     End Function
 
     Private Shared Function BuildProcessResult(analysis As SilaAccountingInsightAnalysisResult) As SilaProcessResult
@@ -205,13 +205,13 @@ Public NotInheritable Class SilaAccountingInsightService
     ''' without a store or item word.
     ''' </summary>
     Private Shared Function LooksLikeInventoryInsight(normalized As String) As Boolean
-        Return SilaCanonicalTerms.ContainsAny(If(normalized, ""), New String() {
+        Return VelratoCanonicalTerms.ContainsAny(If(normalized, ""), New String() {
            "مخزون", "المخزون", "مخزن", "المخزن", "صنف", "اصناف", "أصناف",
            "تكلفة", "رصيدها بالسالب", "بدون تكلفة"})
     End Function
 
     Private Shared Function LooksLikeFinancialRiskInsight(normalized As String) As Boolean
-        Return SilaCanonicalTerms.ContainsAny(If(normalized, ""), New String() {
+        Return VelratoCanonicalTerms.ContainsAny(If(normalized, ""), New String() {
            "اخطاء مالية", "أخطاء مالية", "مخاطر مالية",
            "اكتشف اخطاء", "اكتشف أخطاء", "مؤشرات خطر",
            "راجع النظام", "راجع القيود"})
@@ -235,7 +235,7 @@ Public NotInheritable Class SilaAccountingInsightService
 
     Private Shared Function IsExplicitExecutionRequest(normalized As String) As Boolean
         Dim text As String = If(normalized, "")
-        If SilaCanonicalTerms.ContainsAny(text, New String() {
+        If VelratoCanonicalTerms.ContainsAny(text, New String() {
            "انشئ قيد", "أنشئ قيد", "إنشاء قيد", "اعمل قيد", "سجل قيد",
            "رحل قيد", "رحّل قيد", "ترحيل قيد", "احفظ قيد", "حفظ قيد",
            "انشاء قيد مالي", "إنشاء قيد مالي", "أنشئ قيد مالي"}) Then
@@ -244,8 +244,8 @@ Public NotInheritable Class SilaAccountingInsightService
 
         ' Any action verb combined with any entry, count, invoice or receipt word counts as
         ' execution, even without the exact phrases above.
-        Return SilaCanonicalTerms.ContainsAny(text, New String() {"انشئ", "أنشئ", "إنشاء", "اعمل", "سجل", "احفظ", "نفذ", "نفّذ"}) AndAlso
-               SilaCanonicalTerms.ContainsAny(text, New String() {"قيد", "قيود", "جرد", "فاتورة", "ايصال", "إيصال"})
+        Return VelratoCanonicalTerms.ContainsAny(text, New String() {"انشئ", "أنشئ", "إنشاء", "اعمل", "سجل", "احفظ", "نفذ", "نفّذ"}) AndAlso
+               VelratoCanonicalTerms.ContainsAny(text, New String() {"قيد", "قيود", "جرد", "فاتورة", "ايصال", "إيصال"})
     End Function
 
     Private Shared Function IsActualInventoryCountRequest(normalized As String) As Boolean
@@ -254,15 +254,15 @@ Public NotInheritable Class SilaAccountingInsightService
 
         ' Analysis or difference words override, so asking to analyse a count difference is
         ' still treated as an insight request.
-        If SilaCanonicalTerms.ContainsAny(text, New String() {"حلل", "تحليل", "راجع", "اقترح", "اقتراح", "فرق", "عجز", "فائض"}) Then Return False
-        Return SilaCanonicalTerms.ContainsAny(text, New String() {"صنف", "اصناف", "أصناف", "مخزن", "المخزن", "كمية", "الكميه", "الكمية"})
+        If VelratoCanonicalTerms.ContainsAny(text, New String() {"حلل", "تحليل", "راجع", "اقترح", "اقتراح", "فرق", "عجز", "فائض"}) Then Return False
+        Return VelratoCanonicalTerms.ContainsAny(text, New String() {"صنف", "اصناف", "أصناف", "مخزن", "المخزن", "كمية", "الكميه", "الكمية"})
     End Function
 
     Private Shared Function IsPlainMovementReportRequest(normalized As String) As Boolean
         Dim text As String = If(normalized, "")
         ' Only the exact phrase for inventory movement is excluded, and any analysis word
         ' keeps the message as an insight request.
-        If SilaCanonicalTerms.ContainsAny(text, New String() {"حلل", "تحليل", "راجع", "مراجعة", "اكتشف", "اخطاء", "أخطاء", "مخاطر"}) Then
+        If VelratoCanonicalTerms.ContainsAny(text, New String() {"حلل", "تحليل", "راجع", "مراجعة", "اكتشف", "اخطاء", "أخطاء", "مخاطر"}) Then
             Return False
         End If
 

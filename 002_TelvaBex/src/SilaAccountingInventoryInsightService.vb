@@ -58,9 +58,9 @@ Public NotInheritable Class SilaAccountingInventoryInsightService
 
     Private Shared Function LooksLikeAccountMovementAnalysis(normalized As String) As Boolean
         Dim n = If(normalized, "")
-        Dim hasAnalysis = SilaCanonicalTerms.ContainsAny(n, New String() {"حلل", "تحليل", "راجع", "مراجعة", "لماذا", "سبب", "اسباب", "أسباب", "عجز", "زيادة", "زاد", "ناقص", "نقص"})
-        Dim hasAccount = SilaCanonicalTerms.ContainsAny(n, New String() {"حساب", "كشف حساب", "رصيد", "الخزينة", "خزينة", "الصندوق", "عميل", "مورد"})
-        Dim hasInventory = SilaCanonicalTerms.ContainsAny(n, New String() {"صنف", "الصنف", "مخزون", "المخزون", "مخزن", "المخزن"})
+        Dim hasAnalysis = VelratoCanonicalTerms.ContainsAny(n, New String() {"حلل", "تحليل", "راجع", "مراجعة", "لماذا", "سبب", "اسباب", "أسباب", "عجز", "زيادة", "زاد", "ناقص", "نقص"})
+        Dim hasAccount = VelratoCanonicalTerms.ContainsAny(n, New String() {"حساب", "كشف حساب", "رصيد", "الخزينة", "خزينة", "الصندوق", "عميل", "مورد"})
+        Dim hasInventory = VelratoCanonicalTerms.ContainsAny(n, New String() {"صنف", "الصنف", "مخزون", "المخزون", "مخزن", "المخزن"})
         ' Any item or stock word rules out account-movement analysis, leaving such messages to the
         ' reconciliation path or to other handlers.
         If hasAnalysis AndAlso hasAccount AndAlso Not hasInventory Then Return True
@@ -69,9 +69,9 @@ Public NotInheritable Class SilaAccountingInventoryInsightService
 
     Private Shared Function LooksLikeInventoryAccountReconciliation(normalized As String) As Boolean
         Dim n = If(normalized, "")
-        Dim hasInventory = SilaCanonicalTerms.ContainsAny(n, New String() {"مخزون", "المخزون", "جرد مستمر", "الجرد المستمر"})
-        Dim hasAccounts = SilaCanonicalTerms.ContainsAny(n, New String() {"حساب", "قيود", "قيد", "القيد", "القيود"})
-        Dim hasCompare = SilaCanonicalTerms.ContainsAny(n, New String() {"طابق", "مطابقة", "يطابق", "فرق", "فروقات", "راجع", "حلل", "تحليل", "عجز", "زيادة"})
+        Dim hasInventory = VelratoCanonicalTerms.ContainsAny(n, New String() {"مخزون", "المخزون", "جرد مستمر", "الجرد المستمر"})
+        Dim hasAccounts = VelratoCanonicalTerms.ContainsAny(n, New String() {"حساب", "قيود", "قيد", "القيد", "القيود"})
+        Dim hasCompare = VelratoCanonicalTerms.ContainsAny(n, New String() {"طابق", "مطابقة", "يطابق", "فرق", "فروقات", "راجع", "حلل", "تحليل", "عجز", "زيادة"})
         Return hasInventory AndAlso hasAccounts AndAlso hasCompare
     End Function
 
@@ -258,8 +258,8 @@ Public NotInheritable Class SilaAccountingInventoryInsightService
         }
         AddDateParameters(parameters, range)
 
-        Dim stockConditions = SilaInventoryMovementAnalyzer.BuildInventoryMovementConditions(range, logContext)
-        Dim qtySql = SilaInventoryMovementSemantics.BuildSignedQuantitySql("s", "h")
+        Dim stockConditions = VelratoInventoryMovementAnalyzer.BuildInventoryMovementConditions(range, logContext)
+        Dim qtySql = VelratoInventoryMovementSemantics.BuildSignedQuantitySql("s", "h")
         ' Each line is valued at its signed quantity times the line's cost, falling back to the
         ' item's master cost when the line cost is zero or null. For example, quantity -5 with a
         ' line cost of 0 and an item cost of 12 gives -60.
@@ -275,7 +275,7 @@ Public NotInheritable Class SilaAccountingInventoryInsightService
                               "JOIN TblItem i WITH (NOLOCK) ON i.ItemID = h.ItemID" & vbCrLf & _
                               "WHERE " & String.Join(" AND ", stockConditions.ToArray())
         ' This summary uses only the analyzer's date parameters, because it refers to no account.
-        Dim stockSummaryDt = SilaReadOnlySqlGuard.ExecuteSelect(stockSummarySql, SilaInventoryMovementAnalyzer.BuildDateParameters(range), logContext, "inventory_stock_value_summary")
+        Dim stockSummaryDt = SilaReadOnlySqlGuard.ExecuteSelect(stockSummarySql, VelratoInventoryMovementAnalyzer.BuildDateParameters(range), logContext, "inventory_stock_value_summary")
         Dim stockSummaryRow = If(stockSummaryDt IsNot Nothing AndAlso stockSummaryDt.Rows.Count > 0, stockSummaryDt.Rows(0), Nothing)
         Dim stockValue = SafeDecimal(stockSummaryRow, "StockMovementValue")
 
@@ -363,7 +363,7 @@ Public NotInheritable Class SilaAccountingInventoryInsightService
         ' analyzer's conditions. Both therefore depend on the analyzer's date parameters carrying
         ' those names whenever the range has both ends.
         Dim differenceParams = New List(Of SqlParameter)
-        differenceParams.AddRange(SilaInventoryMovementAnalyzer.BuildDateParameters(range))
+        differenceParams.AddRange(VelratoInventoryMovementAnalyzer.BuildDateParameters(range))
         differenceParams.Add(New SqlParameter("@inventory_account_id", SqlDbType.Int) With {.Value = account.Id.Value})
         Dim differencesDt = SilaReadOnlySqlGuard.ExecuteSelect(differenceSql, differenceParams, logContext, "inventory_recon_differences")
 
@@ -647,7 +647,7 @@ Public NotInheritable Class SilaAccountingInventoryInsightService
     End Function
 
     Private Shared Function WantsAggregateChildren(userText As String) As Boolean
-        Return SilaCanonicalTerms.ContainsAny(SilaAccountingInsightService.Normalize(userText), New String() {
+        Return VelratoCanonicalTerms.ContainsAny(SilaAccountingInsightService.Normalize(userText), New String() {
             "مجمع", "تجميعي", "التابعة", "كل الحسابات", "مع الفروع", "مع الابناء", "مع الأبناء"
         })
     End Function

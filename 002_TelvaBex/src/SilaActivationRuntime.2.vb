@@ -25,7 +25,7 @@ Partial Public Module SilaActivationRuntime
                                            If Not LicenseSession.IsCurrent(plan.Discovery.Work) Then Throw New InvalidOperationException("STALE_CONTEXT")
                                            Dim replacementState As VelratoClientLicenseState = Nothing
                                            Dim currentFingerprint As String = GetCurrentDeviceFingerprint()
-                                           Dim activationService As New SilaModernActivationService(GetActivationConnectionString(8), 8)
+                                           Dim activationService As New VelratoModernActivationService(GetActivationConnectionString(8), 8)
                                            If Not activationService.TryActivate(LicenseSession.ReplacementPaths.AppCode, intent.Code, currentFingerprint, Environment.MachineName, Application.ProductVersion, plan.Discovery.Password, replacementState, intent.RequestId, intent.PreviousCode, intent.BusinessId) Then
                                                ' If the server call itself fails, only the status
                                                ' is set. Allowed and ServerAccepted stay False and
@@ -51,7 +51,7 @@ Partial Public Module SilaActivationRuntime
                                            ' licence already holds the new code.
                                            SaveModernLicenseStateCore(replacementState, intent.Code, previousCode, currentFingerprint, True, True)
                                            If plan.Discovery.Work.Route = SilaLicenseRoute.Grouped Then
-                                               Dim releasedOwner As VelratoCompanyBusinessIdentity = LicenseSession.ReleaseGroupedCompany(plan.Discovery, intent.PreviousBusinessId, AddressOf SilaCompanyBusinessRegistry.ReleaseGroupedBusiness, True)
+                                               Dim releasedOwner As VelratoCompanyBusinessIdentity = LicenseSession.ReleaseGroupedCompany(plan.Discovery, intent.PreviousBusinessId, AddressOf VelratoCompanyBusinessRegistry.ReleaseGroupedBusiness, True)
                                                ' Throwing here skips AcceptSavedReplacement, so in
                                                ' the grouped route the reset store accepts the
                                                ' replacement only after the previous business has
@@ -96,7 +96,7 @@ Partial Public Module SilaActivationRuntime
                 deviceLeaseRequestId = New Guid(identifier)
             End Using
             Dim request As New VelratoGroupedRequest(SilaGroupedOperation.Activate, paths.AppCode, intent.Code, paths.DeviceFingerprint, businessId, context.Epoch, 0L, 0L, Nothing, Nothing, 0L, deviceLeaseRequestId, intent.PreviousCode)
-            Dim response As VelratoGroupedResponse = New SilaGroupedActivationService(GetActivationConnectionString(8), 8).Execute(request, Nothing, Nothing, Nothing)
+            Dim response As VelratoGroupedResponse = New VelratoGroupedActivationService(GetActivationConnectionString(8), 8).Execute(request, Nothing, Nothing, Nothing)
             ' Only a DeviceLease outcome reaches Commit. Every other outcome returns False without
             ' committing the context.
             If response.Outcome <> SilaGroupedOutcome.DeviceLease Then Return False
@@ -232,7 +232,7 @@ Partial Public Module SilaActivationRuntime
                 If savedActivationData Is Nothing OrElse String.IsNullOrWhiteSpace(savedActivationData.System_ACTIVATION) Then
                     result = TryRefreshLicenseOnlineLegacy(SilaLicenseRefreshMode.Manual, 8)
                 Else
-                    Dim activationService As New SilaModernActivationService(GetActivationConnectionString(8), 8)
+                    Dim activationService As New VelratoModernActivationService(GetActivationConnectionString(8), 8)
                     Dim refreshedState As VelratoClientLicenseState = Nothing
                     Dim currentFingerprint As String = GetCurrentDeviceFingerprint()
                     Dim refreshed As Boolean = activationService.TryRefresh(System.Convert.ToString(My.Settings.ApplicationName_).Trim(), savedActivationData.System_ACTIVATION, currentFingerprint, TelvaBexModule.TelvaBexVersion, refreshedState)

@@ -69,7 +69,7 @@ Partial Public Module SilaActivationRuntime
             Dim currentDeviceFingerprint = GetCurrentDeviceFingerprint()
 
             If String.IsNullOrWhiteSpace(currentDeviceFingerprint) OrElse
-           SilaDeviceBindingPolicy.Evaluate(
+           VelratoDeviceBindingPolicy.Evaluate(
                deviceFingerprint,
                currentDeviceFingerprint,
                True) <> SilaDeviceBindingStatus.Matched Then
@@ -389,9 +389,9 @@ Partial Public Module SilaActivationRuntime
         ' decision pass, while an expiry equal to the decision time fails.
         If activationType <> "Full Version" Then
             If Not row.Table.Columns.Contains("ActivationExpire") OrElse
-               Not SilaActivationFallbackPolicy.TryReadOriginalDate(row("ActivationExpire"), terms.ExpiresAt) OrElse
+               Not VelratoActivationFallbackPolicy.TryReadOriginalDate(row("ActivationExpire"), terms.ExpiresAt) OrElse
                Not row.Table.Columns.Contains("ActivationTrailStart") OrElse
-               Not SilaActivationFallbackPolicy.TryReadOriginalDate(row("ActivationTrailStart"), terms.StartsAt) OrElse
+               Not VelratoActivationFallbackPolicy.TryReadOriginalDate(row("ActivationTrailStart"), terms.StartsAt) OrElse
                Not row.Table.Columns.Contains("ActivationTrailPeriod") OrElse
                Not Integer.TryParse(Convert.ToString(row("ActivationTrailPeriod")), terms.TrialDays) OrElse
                terms.TrialDays < 0 OrElse terms.ExpiresAt.ToUniversalTime() <= decisionUtc OrElse
@@ -399,10 +399,10 @@ Partial Public Module SilaActivationRuntime
                terms.StartsAt > terms.ExpiresAt Then Return Nothing
         Else
             If row.Table.Columns.Contains("ActivationTrailStart") Then
-                SilaActivationFallbackPolicy.TryReadOriginalDate(row("ActivationTrailStart"), terms.StartsAt)
+                VelratoActivationFallbackPolicy.TryReadOriginalDate(row("ActivationTrailStart"), terms.StartsAt)
             End If
             If row.Table.Columns.Contains("ActivationExpire") Then
-                SilaActivationFallbackPolicy.TryReadOriginalDate(row("ActivationExpire"), terms.ExpiresAt)
+                VelratoActivationFallbackPolicy.TryReadOriginalDate(row("ActivationExpire"), terms.ExpiresAt)
             End If
             ' A full version with no start date falls back to activeDate joined to activetime by a
             ' space. If that cannot be parsed, the start stays Date.MinValue.
@@ -412,7 +412,7 @@ Partial Public Module SilaActivationRuntime
                 If row.Table.Columns.Contains("activetime") AndAlso Not row.IsNull("activetime") Then
                     activeStamp &= " " & Convert.ToString(row("activetime"))
                 End If
-                If Not SilaActivationFallbackPolicy.TryReadOriginalDate(activeStamp, terms.StartsAt) Then
+                If Not VelratoActivationFallbackPolicy.TryReadOriginalDate(activeStamp, terms.StartsAt) Then
                     terms.StartsAt = Date.MinValue
                 End If
             End If

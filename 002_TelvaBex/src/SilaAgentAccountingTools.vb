@@ -43,7 +43,7 @@ Public NotInheritable Class SilaAgentAccountingTools
                 SilaAgentText.Prop("output", "string", "text أو pdf.", New String() {"text", "pdf"})
             }, "statement"),
             .AnyPermission = {"BarFinancialStatements"},
-            .IsAvailable = Function(ctx) SilaAgentCoreTools.SafeBool(Function() SilaModuleAccessService.ScopeAvailable("FinancialSheets")),
+            .IsAvailable = Function(ctx) SilaAgentCoreTools.SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("FinancialSheets")),
             .Handler = Function(ctx, args) Task.FromResult(FinancialStatements(ctx, args))
         })
 
@@ -112,7 +112,7 @@ Public NotInheritable Class SilaAgentAccountingTools
         Dim treeCostId As Long = 0
         Dim costText = SilaAgentText.Str(args, "cost_center")
         If costText <> "" Then
-            Dim costRes = SilaCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = costText}, ctx.LogContext)
+            Dim costRes = VelratoCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = costText}, ctx.LogContext)
             If costRes Is Nothing OrElse Not costRes.IsResolved Then
                 Return SilaAgentToolResult.Fail("مركز التكلفة غير محدد بدقة.")
             End If
@@ -129,10 +129,10 @@ Public NotInheritable Class SilaAgentAccountingTools
         Dim projectText = SilaAgentText.Str(args, "project")
         If projectText <> "" Then
             ' A project name is refused outright when projects are disabled, before any lookup.
-            If Not SilaAgentCoreTools.SafeBool(Function() SilaProjectSettings.IsEnabled()) Then
+            If Not SilaAgentCoreTools.SafeBool(Function() VelratoProjectSettings.IsEnabled()) Then
                 Return SilaAgentToolResult.Fail("نظام المشاريع غير مفعل في هذه الشركة.")
             End If
-            projectId = SilaAgentDimensionTools.ResolveProjectId(cn, projectText)
+            projectId = VelratoAgentDimensionTools.ResolveProjectId(cn, projectText)
             If projectId <= 0 Then
                 Return SilaAgentToolResult.Fail("لم أجد مشروعًا بهذا الاسم. استعمل list_projects.")
             End If
@@ -140,7 +140,7 @@ Public NotInheritable Class SilaAgentAccountingTools
 
         Dim fromBranch As Long = 0, toBranch As Long = 0, branchError As String = ""
         ' Branch resolution writes its own message into branchError, which is returned unchanged.
-        If Not SilaAgentDimensionTools.ResolveBranchScope(ctx, SilaAgentText.Str(args, "branch"), fromBranch, toBranch, branchError) Then
+        If Not VelratoAgentDimensionTools.ResolveBranchScope(ctx, SilaAgentText.Str(args, "branch"), fromBranch, toBranch, branchError) Then
             Return SilaAgentToolResult.Fail(branchError)
         End If
 
@@ -336,7 +336,7 @@ Public NotInheritable Class SilaAgentAccountingTools
         Dim projectId = NativeAnalysisChoice(studio, "project_id", SilaAgentText.Str(args, "project"))
         Dim currencyId = NativeAnalysisChoice(studio, "currency_id", SilaAgentText.Str(args, "currency"))
         Dim fromBranch As Long = 0, toBranch As Long = 0, branchError As String = ""
-        If Not SilaAgentDimensionTools.ResolveBranchScope(ctx, SilaAgentText.Str(args, "branch"), fromBranch, toBranch, branchError) Then
+        If Not VelratoAgentDimensionTools.ResolveBranchScope(ctx, SilaAgentText.Str(args, "branch"), fromBranch, toBranch, branchError) Then
             Return SilaAgentToolResult.Fail(branchError)
         End If
 
@@ -387,7 +387,7 @@ Public NotInheritable Class SilaAgentAccountingTools
         Dim projectId = NativeAnalysisChoice(studio, "project_id", SilaAgentText.Str(args, "project"))
         Dim currencyId = NativeAnalysisChoice(studio, "currency_id", SilaAgentText.Str(args, "currency"))
         Dim fromBranch As Long = 0, toBranch As Long = 0, branchError As String = ""
-        If Not SilaAgentDimensionTools.ResolveBranchScope(ctx, SilaAgentText.Str(args, "branch"), fromBranch, toBranch, branchError) Then
+        If Not VelratoAgentDimensionTools.ResolveBranchScope(ctx, SilaAgentText.Str(args, "branch"), fromBranch, toBranch, branchError) Then
             Return SilaAgentToolResult.Fail(branchError)
         End If
 
@@ -431,7 +431,7 @@ Public NotInheritable Class SilaAgentAccountingTools
         ' currencies up under currency_id.
         Dim currencyId = NativeAnalysisChoice(studio, "curr_id", SilaAgentText.Str(args, "currency"))
         Dim fromBranch As Long = 0, toBranch As Long = 0, branchError As String = ""
-        If Not SilaAgentDimensionTools.ResolveBranchScope(ctx, SilaAgentText.Str(args, "branch"), fromBranch, toBranch, branchError) Then
+        If Not VelratoAgentDimensionTools.ResolveBranchScope(ctx, SilaAgentText.Str(args, "branch"), fromBranch, toBranch, branchError) Then
             Return SilaAgentToolResult.Fail(branchError)
         End If
         ' Every value is an invariant string except hide_zero, which is sent as a JSON Boolean.
@@ -500,7 +500,7 @@ Public NotInheritable Class SilaAgentAccountingTools
         Dim treeCostId = NativeAnalysisChoice(studio, "tree_cost_id", SilaAgentText.Str(args, "cost_center"))
         Dim projectId = NativeAnalysisChoice(studio, "project_id", SilaAgentText.Str(args, "project"))
         Dim fromBranch As Long = 0, toBranch As Long = 0, branchError As String = ""
-        If Not SilaAgentDimensionTools.ResolveBranchScope(ctx, SilaAgentText.Str(args, "branch"), fromBranch, toBranch, branchError) Then
+        If Not VelratoAgentDimensionTools.ResolveBranchScope(ctx, SilaAgentText.Str(args, "branch"), fromBranch, toBranch, branchError) Then
             Return SilaAgentToolResult.Fail(branchError)
         End If
         Dim result = SilaNativeInventoryReview.Read(studio, fromDate, toDate, itemId, storeId, treeCostId, projectId, fromBranch, ctx.CancellationToken)
@@ -535,7 +535,7 @@ Public NotInheritable Class SilaAgentAccountingTools
             If value <> "" Then
                 ' Each name must resolve on its own, so one unresolved name fails the whole
                 ' comparison.
-                Dim resolved = SilaCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = value}, ctx.LogContext)
+                Dim resolved = VelratoCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = value}, ctx.LogContext)
                 If resolved Is Nothing OrElse Not resolved.IsResolved Then Return SilaAgentToolResult.Fail("مركز التكلفة غير محدد بدقة. اختر اسمه الكامل.")
                 costCenters.Add(CLng(resolved.ResolvedEntity.Id))
             End If
@@ -544,11 +544,11 @@ Public NotInheritable Class SilaAgentAccountingTools
         Dim fromBranch As Long = 0, toBranch As Long = 0
         Dim projectName = SilaAgentText.Str(args, "project")
         If projectName <> "" Then
-            projectId = SilaAgentDimensionTools.ResolveProjectId(studio.Source, projectName)
+            projectId = VelratoAgentDimensionTools.ResolveProjectId(studio.Source, projectName)
             If projectId <= 0 Then Return SilaAgentToolResult.Fail("المشروع غير محدد بدقة.")
         End If
         Dim branchError As String = ""
-        If Not SilaAgentDimensionTools.ResolveBranchScope(ctx, SilaAgentText.Str(args, "branch"), fromBranch, toBranch, branchError) Then
+        If Not VelratoAgentDimensionTools.ResolveBranchScope(ctx, SilaAgentText.Str(args, "branch"), fromBranch, toBranch, branchError) Then
             Return SilaAgentToolResult.Fail(branchError)
         End If
         Dim result = SilaNativeAccountingAnalysis.CostCenters(studio, fromDate, toDate, costCenters, projectId, fromBranch, ctx.CancellationToken, ctx.LogContext)
@@ -598,10 +598,10 @@ Public NotInheritable Class SilaAgentAccountingTools
         Dim treeCostId = NativeAnalysisChoice(studio, "tree_cost_id", SilaAgentText.Str(args, "cost_center"))
         Dim projectId = NativeAnalysisChoice(studio, "project_id", SilaAgentText.Str(args, "project"))
         Dim fromBranch As Long = 0, toBranch As Long = 0, branchError As String = ""
-        If Not SilaAgentDimensionTools.ResolveBranchScope(ctx, SilaAgentText.Str(args, "branch"), fromBranch, toBranch, branchError) Then
+        If Not VelratoAgentDimensionTools.ResolveBranchScope(ctx, SilaAgentText.Str(args, "branch"), fromBranch, toBranch, branchError) Then
             Return SilaAgentToolResult.Fail(branchError)
         End If
-        Dim result = SilaNativeInventoryCostReconciliation.Read(studio, fromDate, toDate, itemId, storeId, treeCostId, projectId, fromBranch, ctx.CancellationToken)
+        Dim result = VelratoNativeInventoryCostReconciliation.Read(studio, fromDate, toDate, itemId, storeId, treeCostId, projectId, fromBranch, ctx.CancellationToken)
         SilaAgentFinancialReadBridge.DemandSession(ctx, studio)
         If result.Rows.Count = 0 Then Return SilaAgentToolResult.Text("لا توجد مستندات بيع أو مردود بيع ضمن الفترة والاختيارات المحددة.", 0)
         Dim title = "مطابقة تكلفة البيع مع القيد"
@@ -649,7 +649,7 @@ Public NotInheritable Class SilaAgentAccountingTools
         Dim projectId = NativeAnalysisChoice(studio, "project_id", SilaAgentText.Str(args, "project"))
         Dim currencyId = NativeAnalysisChoice(studio, "currency_id", SilaAgentText.Str(args, "currency"))
         Dim fromBranch As Long = 0, toBranch As Long = 0, branchError As String = ""
-        If Not SilaAgentDimensionTools.ResolveBranchScope(ctx, SilaAgentText.Str(args, "branch"), fromBranch, toBranch, branchError) Then
+        If Not VelratoAgentDimensionTools.ResolveBranchScope(ctx, SilaAgentText.Str(args, "branch"), fromBranch, toBranch, branchError) Then
             Return SilaAgentToolResult.Fail(branchError)
         End If
 
@@ -731,7 +731,7 @@ Public NotInheritable Class SilaAgentAccountingTools
     ''' </summary>
     Private Shared Function NativeAnalysisChoice(context As VelratoReportStudioContext, key As String, text As String) As Long
         If String.IsNullOrWhiteSpace(text) Then Return 0
-        Dim rows = SilaReportStudioEntityResolution.Choices(context, key, text, Nothing)
+        Dim rows = VelratoReportStudioEntityResolution.Choices(context, key, text, Nothing)
         If rows.Count <> 1 Then Throw New ArgumentException("الاختيار غير محدد بدقة. اكتب الاسم الكامل أو الرقم الظاهر في المنظومة.")
         Dim id As Long
         ' NumberStyles.None accepts plain digits only. "42" parses, while " 42", "-3", "+7" and
@@ -815,17 +815,17 @@ Public NotInheritable Class SilaAgentAccountingTools
         Dim treeCostId As Long = 0, projectId As Long = 0, fromBranch As Long = 0, toBranch As Long = 0
         Dim costText = SilaAgentText.Str(args, "cost_center")
         If costText <> "" Then
-            Dim costRes = SilaCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = costText}, ctx.LogContext)
+            Dim costRes = VelratoCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = costText}, ctx.LogContext)
             If costRes Is Nothing OrElse Not costRes.IsResolved Then Return SilaAgentToolResult.Fail("مركز التكلفة غير محدد بدقة.")
             treeCostId = CLng(costRes.ResolvedEntity.Id)
         End If
         Dim projectText = SilaAgentText.Str(args, "project")
         If projectText <> "" Then
-            projectId = SilaAgentDimensionTools.ResolveProjectId(studio.Source, projectText)
+            projectId = VelratoAgentDimensionTools.ResolveProjectId(studio.Source, projectText)
             If projectId <= 0 Then Return SilaAgentToolResult.Fail("المشروع غير محدد بدقة.")
         End If
         Dim branchError As String = ""
-        If Not SilaAgentDimensionTools.ResolveBranchScope(ctx, SilaAgentText.Str(args, "branch"), fromBranch, toBranch, branchError) Then
+        If Not VelratoAgentDimensionTools.ResolveBranchScope(ctx, SilaAgentText.Str(args, "branch"), fromBranch, toBranch, branchError) Then
             Return SilaAgentToolResult.Fail(branchError)
         End If
 

@@ -17,7 +17,7 @@ Public NotInheritable Class SilaAgentActivityTools
             .Schema = SilaAgentText.ObjectSchema({SilaAgentText.Prop("year", "integer", "سنة الكشوف (اختياري).", Nothing),
                 SilaAgentText.Prop("top", "integer", "عدد الكشوف (افتراضي 12).", Nothing)}),
             .AnyPermission = {"BarPayrollRun"},
-            .IsAvailable = Function(ctx) SilaAgentCoreTools.SafeBool(Function() SilaModuleAccessService.ScopeAvailable("Payroll") AndAlso SilaAgentOperationsTools.TableExists("TblPayrollRun")),
+            .IsAvailable = Function(ctx) SilaAgentCoreTools.SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("Payroll") AndAlso SilaAgentOperationsTools.TableExists("TblPayrollRun")),
             .Handler = Function(ctx, args) Task.FromResult(PayrollRuns(ctx, args))
         })
 
@@ -31,7 +31,7 @@ Public NotInheritable Class SilaAgentActivityTools
             .Description = "تقارير الأصول الثابتة في سيلا (قراءة فقط).",
             .Schema = SilaAgentText.ObjectSchema(assetProps, "report"),
             .AnyPermission = {"BarFixedAssetReports"},
-            .IsAvailable = Function(ctx) SilaAgentCoreTools.SafeBool(Function() SilaModuleAccessService.ScopeAvailable("FixedAssets") AndAlso SilaAgentOperationsTools.TableExists("TblFixedAsset")),
+            .IsAvailable = Function(ctx) SilaAgentCoreTools.SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("FixedAssets") AndAlso SilaAgentOperationsTools.TableExists("TblFixedAsset")),
             .Handler = Function(ctx, args) Task.FromResult(FixedAssets(ctx, args))
         })
 

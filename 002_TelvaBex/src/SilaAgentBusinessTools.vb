@@ -24,7 +24,7 @@ Public NotInheritable Class SilaAgentBusinessTools
                 SilaAgentText.Prop("top", "integer", "عدد الأوامر (افتراضي 30).", Nothing)
             }, New String() {}),
             .AnyPermission = {"BarGarmetraAmal", "BarGarmetraAmalHaraka"},
-            .IsAvailable = Function(ctx) SilaAgentCoreTools.SafeBool(Function() SilaModuleAccessService.ScopeAvailable("WorkOrders") AndAlso SilaAgentOperationsTools.TableExists("TblGarmetraAmal")),
+            .IsAvailable = Function(ctx) SilaAgentCoreTools.SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("WorkOrders") AndAlso SilaAgentOperationsTools.TableExists("TblGarmetraAmal")),
             .Handler = Function(ctx, args) Task.FromResult(WorkOrders(ctx, args))
         })
 
@@ -36,7 +36,7 @@ Public NotInheritable Class SilaAgentBusinessTools
                 SilaAgentText.Prop("top", "integer", "عدد الصفوف (افتراضي 30).", Nothing)
             }, {"view"}),
             .AnyPermission = {"BarTarkeba", "BarFatoraEntaj"},
-            .IsAvailable = Function(ctx) SilaAgentCoreTools.SafeBool(Function() SilaModuleAccessService.ScopeAvailable("WorkOrders") AndAlso SilaAgentOperationsTools.TableExists("TblTarkeba")),
+            .IsAvailable = Function(ctx) SilaAgentCoreTools.SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("WorkOrders") AndAlso SilaAgentOperationsTools.TableExists("TblTarkeba")),
             .Handler = Function(ctx, args) Task.FromResult(Manufacturing(ctx, args))
         })
 
@@ -47,7 +47,7 @@ Public NotInheritable Class SilaAgentBusinessTools
                 SilaAgentText.Prop("query", "string", "جزء من اسم الأصل أو رمزه؛ فارغ = أحدث الأصول.", Nothing)
             }, New String() {}),
             .AnyPermission = {"BarFixedAssetCard", "BarFixedAssetCenter", "BarFixedAssetReports"},
-            .IsAvailable = Function(ctx) SilaAgentCoreTools.SafeBool(Function() SilaModuleAccessService.ScopeAvailable("FixedAssets") AndAlso SilaAgentOperationsTools.TableExists("TblFixedAsset")),
+            .IsAvailable = Function(ctx) SilaAgentCoreTools.SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("FixedAssets") AndAlso SilaAgentOperationsTools.TableExists("TblFixedAsset")),
             .Handler = Function(ctx, args) Task.FromResult(FixedAssetCard(ctx, SilaAgentText.Str(args, "query")))
         })
 
@@ -64,7 +64,7 @@ Public NotInheritable Class SilaAgentBusinessTools
             .Description = "الغرف (الفنادق والإيواء الفندقي): كل غرفة وسعرها وهل هي مشغولة الآن (فاتورة حجز دخلت ولم تغادر بعد) وتاريخ المغادرة المتوقع. مثال: rooms_status{}.",
             .Schema = SilaAgentText.ObjectSchema(Nothing, New String() {}),
             .AnyPermission = {"BarRoom", "BarRoomHaraka", "BarFatoraHajez"},
-            .IsAvailable = Function(ctx) SilaAgentCoreTools.SafeBool(Function() SilaModuleAccessService.ScopeAvailable("Rooms") AndAlso SilaAgentOperationsTools.TableExists("TblRoom")),
+            .IsAvailable = Function(ctx) SilaAgentCoreTools.SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("Rooms") AndAlso SilaAgentOperationsTools.TableExists("TblRoom")),
             .Handler = Function(ctx, args) Task.FromResult(RoomsStatus(ctx))
         })
 
@@ -75,7 +75,7 @@ Public NotInheritable Class SilaAgentBusinessTools
                 SilaAgentText.Prop("days", "integer", "عدد الأيام الأخيرة (افتراضي 7).", Nothing)
             }, New String() {}),
             .AnyPermission = {"BarWhatsApp"},
-            .IsAvailable = Function(ctx) SilaAgentCoreTools.SafeBool(Function() SilaModuleAccessService.ScopeAvailable("WhatsApp") AndAlso SilaAgentOperationsTools.TableExists("TblWhatsAppOutbox")),
+            .IsAvailable = Function(ctx) SilaAgentCoreTools.SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("WhatsApp") AndAlso SilaAgentOperationsTools.TableExists("TblWhatsAppOutbox")),
             .Handler = Function(ctx, args) Task.FromResult(WhatsAppStatus(ctx, args))
         })
 
@@ -196,7 +196,7 @@ WHERE ISNULL(a.Del,0) <> 1" & where & " ORDER BY a.FixedAssetID DESC", params, c
             End If
         End If
         ' Each module check goes through SafeBool via OnOff.
-        text.AppendLine("المشاريع: " & OnOff(Function() SilaProjectSettings.IsEnabled()) & "، الفروع: " & OnOff(Function() SilaBranchSettings.IsEnabled()) &
+        text.AppendLine("المشاريع: " & OnOff(Function() VelratoProjectSettings.IsEnabled()) & "، الفروع: " & OnOff(Function() VelratoBranchSettings.IsEnabled()) &
             "، الحساب التحليلي: " & OnOff(Function() SilaSubLedgerSettings.IsEnabled()) & "، مراكز التكلفة: " & OnOff(Function() SilaCostCenterSettings.IsEnabled()))
         Dim c = SilaSqlExecutor.ExecuteLookup(
 "SELECT (SELECT COUNT(*) FROM TblSheet WHERE ISNULL(Del,0) <> 1) AS Books, (SELECT COUNT(*) FROM TblUser) AS Users,

@@ -262,7 +262,7 @@ Public NotInheritable Class SilaAgentCommitments
     End Sub
 
     Public Shared Function ProgressLabelFor(toolName As String, argumentsJson As String) As String
-        Dim args = SilaAgentRuntime.ParseArguments(argumentsJson)
+        Dim args = VelratoAgentRuntime.ParseArguments(argumentsJson)
         Select Case (If(toolName, "")).ToLowerInvariant()
             Case "sila_report"
                 Dim reportCode = SilaAgentText.Str(args, "report").ToLowerInvariant()
@@ -301,7 +301,7 @@ Public NotInheritable Class SilaAgentCommitments
     End Function
 
     Private Shared Function PeriodFromArguments(argumentsJson As String) As String
-        Dim args = SilaAgentRuntime.ParseArguments(argumentsJson)
+        Dim args = VelratoAgentRuntime.ParseArguments(argumentsJson)
         If args Is Nothing Then Return ""
         Dim fromDate = SilaAgentText.Str(args, "from")
         Dim toDate = SilaAgentText.Str(args, "to")
@@ -363,7 +363,7 @@ Public NotInheritable Class SilaAgentCommitments
     End Function
 
     Private Shared Function DraftTitle(argumentsJson As String) As String
-        Dim args = SilaAgentRuntime.ParseArguments(argumentsJson)
+        Dim args = VelratoAgentRuntime.ParseArguments(argumentsJson)
         Dim documents = TryCast(args("documents"), JArray)
         If documents IsNot Nothing Then Return If(documents.Count = 1, "مراجعة مستند قبل الحفظ", "مراجعة " & documents.Count.ToString(Globalization.CultureInfo.InvariantCulture) & " مستندات قبل الحفظ")
         Select Case SilaAgentText.Str(args, "kind").ToLowerInvariant()
@@ -395,7 +395,7 @@ Public NotInheritable Class SilaAgentCommitments
         entry.Period = PeriodFromArguments(argumentsJson)
         If entry.Period = "" Then entry.Period = PeriodInText(text)
         entry.Headline = Headline(text)
-        Dim userText = If(result.UserFacing Is Nothing, "", SilaAgentRuntime.PlainTextKeepingLines(If(result.UserFacing.MessageText, "")))
+        Dim userText = If(result.UserFacing Is Nothing, "", VelratoAgentRuntime.PlainTextKeepingLines(If(result.UserFacing.MessageText, "")))
         entry.DocumentNumbers.AddRange(DocumentNumbersIn(userText & vbLf & text))
         ' Offers are consumed even when the call failed. A failed call's offers are then never
         ' announced by a later fact.
@@ -429,7 +429,7 @@ Public NotInheritable Class SilaAgentCommitments
     ''' </summary>
     Public Function RecordAction(data As String, label As String, legacy As SilaProcessResult) As Fact
         Dim entry As New Fact With {.Tool = "button"}
-        Dim text = If(legacy Is Nothing, "", SilaAgentRuntime.PlainTextKeepingLines(If(legacy.MessageText, "")))
+        Dim text = If(legacy Is Nothing, "", VelratoAgentRuntime.PlainTextKeepingLines(If(legacy.MessageText, "")))
         If legacy IsNot Nothing AndAlso legacy.Succeeded Then entry.NumericEvidence = text
         If legacy Is Nothing OrElse (Not legacy.Succeeded AndAlso Not legacy.NeedsUserPick) Then
             entry.State = StateFailed
@@ -502,14 +502,14 @@ Public NotInheritable Class SilaAgentCommitments
             If picker.Success Then
                 Dim pickerId As Integer
                 Dim pickerName = picker.Groups(3).Value.Trim()
-                If Integer.TryParse(SilaCanonicalTerms.NormalizeDigitsToWestern(picker.Groups(2).Value), Globalization.NumberStyles.Integer, Globalization.CultureInfo.InvariantCulture, pickerId) AndAlso pickerId > 0 AndAlso pickerName <> "" AndAlso pickerName.Length <= 120 Then
+                If Integer.TryParse(VelratoCanonicalTerms.NormalizeDigitsToWestern(picker.Groups(2).Value), Globalization.NumberStyles.Integer, Globalization.CultureInfo.InvariantCulture, pickerId) AndAlso pickerId > 0 AndAlso pickerName <> "" AndAlso pickerName.Length <= 120 Then
                     Return New Entity With {.Kind = "choice", .Id = pickerId, .Name = pickerName}
                 End If
             End If
             Return Nothing
         End If
         Dim choiceId As Integer
-        If Not Integer.TryParse(SilaCanonicalTerms.NormalizeDigitsToWestern(choice.Groups(2).Value), Globalization.NumberStyles.Integer, Globalization.CultureInfo.InvariantCulture, choiceId) OrElse choiceId <= 0 Then Return Nothing
+        If Not Integer.TryParse(VelratoCanonicalTerms.NormalizeDigitsToWestern(choice.Groups(2).Value), Globalization.NumberStyles.Integer, Globalization.CultureInfo.InvariantCulture, choiceId) OrElse choiceId <= 0 Then Return Nothing
         Dim choiceName = Regex.Replace(choice.Groups(1).Value, "\s+", " ").Trim().Trim("«"c, "»"c, """"c).Trim()
         If choiceName = "" OrElse choiceName.Length > 120 Then Return Nothing
         Return New Entity With {.Kind = "choice", .Id = choiceId, .Name = choiceName}
@@ -547,7 +547,7 @@ Public NotInheritable Class SilaAgentCommitments
         Dim merged As New List(Of Entity)
         If entities Is Nothing Then Return merged
         For Each candidate In entities.Reverse()
-            If candidate IsNot Nothing AndAlso candidate.Id > 0 AndAlso Not String.IsNullOrWhiteSpace(candidate.Name) AndAlso Not merged.Any(Function(e) (e.Kind = candidate.Kind AndAlso e.Id = candidate.Id) OrElse String.Equals(SilaAgentEntityScoring.Normalize(e.Name), SilaAgentEntityScoring.Normalize(candidate.Name), StringComparison.Ordinal)) Then
+            If candidate IsNot Nothing AndAlso candidate.Id > 0 AndAlso Not String.IsNullOrWhiteSpace(candidate.Name) AndAlso Not merged.Any(Function(e) (e.Kind = candidate.Kind AndAlso e.Id = candidate.Id) OrElse String.Equals(VelratoAgentEntityScoring.Normalize(e.Name), VelratoAgentEntityScoring.Normalize(candidate.Name), StringComparison.Ordinal)) Then
                 merged.Add(candidate)
                 If merged.Count >= 12 Then Exit For
             End If
@@ -706,7 +706,7 @@ Public NotInheritable Class SilaAgentCommitments
         ' exactly three digits follow it. It also strips markdown marks and a leading bullet,
         ' collapses whitespace and trims a final full stop. Example: "- **المبيعات: ١٢٬٥٠٠.**"
         ' becomes "المبيعات: 12500".
-        Return Regex.Replace(Regex.Replace(Regex.Replace(Regex.Replace(SilaCanonicalTerms.NormalizeDigitsToWestern(If(value, "")).Replace("٬", ",").Replace("٫", ".").Replace("−", "-").Replace("٪", "%"), "(?<=\d),(?=\d{3}(?:\D|$))", ""), "[*`_]", ""), "(?m)^\s*[-•]\s+", ""), "\s+", " ").Trim().TrimEnd("."c, "۔"c)
+        Return Regex.Replace(Regex.Replace(Regex.Replace(Regex.Replace(VelratoCanonicalTerms.NormalizeDigitsToWestern(If(value, "")).Replace("٬", ",").Replace("٫", ".").Replace("−", "-").Replace("٪", "%"), "(?<=\d),(?=\d{3}(?:\D|$))", ""), "[*`_]", ""), "(?m)^\s*[-•]\s+", ""), "\s+", " ").Trim().TrimEnd("."c, "۔"c)
     End Function
 
     Friend Shared Function ClaimsDraft(text As String) As Boolean
@@ -738,7 +738,7 @@ Public NotInheritable Class SilaAgentCommitments
 
     Private Shared Function FinancialNumbers(text As String) As List(Of KeyValuePair(Of String, Decimal))
         Dim result As New List(Of KeyValuePair(Of String, Decimal))
-        Dim normalized = SilaCanonicalTerms.NormalizeDigitsToWestern(If(text, "")).Replace("٬", ",").Replace("٫", ".").Replace("−", "-")
+        Dim normalized = VelratoCanonicalTerms.NormalizeDigitsToWestern(If(text, "")).Replace("٬", ",").Replace("٫", ".").Replace("−", "-")
         ' ISO dates are blanked first so the year, month and day are not counted as amounts.
         normalized = Regex.Replace(normalized, "\b\d{4}-\d{2}-\d{2}\b", " ")
         ' Keys carry the kind and a G29 form, so "1,200.00" and "1200" share the key "number:1200"
@@ -801,7 +801,7 @@ Public NotInheritable Class SilaAgentCommitments
             ' Items must be 2 to 80 characters with no amounts and no Telegram mention. The sink
             ' keeps at most three distinct items.
             If item.Length < 2 OrElse item.Length > 80 Then Continue For
-            If SilaAgentRuntime.ExtractAmounts(item).Count > 0 Then Continue For
+            If VelratoAgentRuntime.ExtractAmounts(item).Count > 0 Then Continue For
             If Regex.IsMatch(item, "Telegram|تيليجرام|تليجرام", RegexOptions.IgnoreCase) Then Continue For
             If sink IsNot Nothing AndAlso sink.Count < 3 AndAlso Not sink.Contains(item) Then sink.Add(item)
         Next

@@ -106,7 +106,7 @@ Public NotInheritable Class SilaAgentCoreTools
             .Name = "resume_pending",
             .Description = "أكمل العملية المعلّقة الموصوفة في قسم «عملية معلّقة» بجواب المستخدم (مثل: القيمة 5000، البيان دفعة، اسم الحساب). لا تستعملها لطلب جديد.",
             .Schema = SilaAgentText.ObjectSchema({SilaAgentText.Prop("answer", "string", "جواب المستخدم كما كتبه.", Nothing)}, New String() {"answer"}),
-            .IsAvailable = Function(ctx) SilaAssistantGateway.IsWebTurn AndAlso SilaAgentCompanyContext.PendingDescription(ctx.ChatId) <> "",
+            .IsAvailable = Function(ctx) SilaAssistantGateway.IsWebTurn AndAlso VelratoAgentCompanyContext.PendingDescription(ctx.ChatId) <> "",
             .Handler = AddressOf ResumePendingAsync})
 
         l.Add(New SilaAgentTool With {
@@ -164,15 +164,15 @@ Public NotInheritable Class SilaAgentCoreTools
                       ", group: " & ctx.Session.GroupName & " (" & ctx.Session.GroupNo.ToString(CultureInfo.InvariantCulture) & ")")
         ' Unlike the feature flags below, this check is not wrapped in SafeBool.
         sb.AppendLine("can_view_cost_and_profit: " & SilaPermissionService.CanViewCostAndProfit(ctx.LogContext).ToString())
-        sb.AppendLine("projects_enabled: " & SafeBool(Function() SilaProjectSettings.IsEnabled()).ToString())
-        sb.AppendLine("branches_enabled: " & SafeBool(Function() SilaBranchSettings.IsEnabled()).ToString())
+        sb.AppendLine("projects_enabled: " & SafeBool(Function() VelratoProjectSettings.IsEnabled()).ToString())
+        sb.AppendLine("branches_enabled: " & SafeBool(Function() VelratoBranchSettings.IsEnabled()).ToString())
         sb.AppendLine("subledger_enabled: " & SafeBool(Function() SilaSubLedgerSettings.IsEnabled()).ToString())
         sb.AppendLine("cost_centers_enabled: " & SafeBool(Function() SilaCostCenterSettings.IsEnabled()).ToString())
-        sb.AppendLine("hospital_licensed: " & SafeBool(Function() SilaModuleAccessService.ScopeAvailable("Hospital")).ToString())
-        sb.AppendLine("shifts_licensed: " & SafeBool(Function() SilaModuleAccessService.ScopeAvailable("Shifts")).ToString())
-        sb.AppendLine("payroll_licensed: " & SafeBool(Function() SilaModuleAccessService.ScopeAvailable("Payroll")).ToString())
-        sb.AppendLine("fixed_assets_licensed: " & SafeBool(Function() SilaModuleAccessService.ScopeAvailable("FixedAssets")).ToString())
-        sb.AppendLine("work_orders_licensed: " & SafeBool(Function() SilaModuleAccessService.ScopeAvailable("WorkOrders")).ToString())
+        sb.AppendLine("hospital_licensed: " & SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("Hospital")).ToString())
+        sb.AppendLine("shifts_licensed: " & SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("Shifts")).ToString())
+        sb.AppendLine("payroll_licensed: " & SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("Payroll")).ToString())
+        sb.AppendLine("fixed_assets_licensed: " & SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("FixedAssets")).ToString())
+        sb.AppendLine("work_orders_licensed: " & SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("WorkOrders")).ToString())
         ' The date uses an invariant yyyy-MM-dd format, so it does not depend on the server
         ' culture.
         sb.AppendLine("today: " & DateTime.Today.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture))
@@ -230,7 +230,7 @@ Public NotInheritable Class SilaAgentCoreTools
             Case "store"
                 result = SilaStoreResolver.Resolve(sample, ctx.LogContext)
             Case "cost_center"
-                result = SilaCostCenterResolver.Resolve(sample, ctx.LogContext)
+                result = VelratoCostCenterResolver.Resolve(sample, ctx.LogContext)
         End Select
 
         If result Is Nothing Then Return SilaAgentToolResult.Text("لا توجد نتائج.", 0)
@@ -247,7 +247,7 @@ Public NotInheritable Class SilaAgentCoreTools
                 ' scorer can tell apart accounts that share a name.
                 versions = SilaTreeResolver.ParentNames(accountIds, ctx.LogContext)
             End If
-            Return SilaAgentEntityScoring.Decide(kind, q, result, versions)
+            Return VelratoAgentEntityScoring.Decide(kind, q, result, versions)
         End If
 
         If result.IsResolved Then
@@ -313,15 +313,15 @@ Public NotInheritable Class SilaAgentCoreTools
     End Function
 
     Friend Shared Function NamesAgree(given As String, actual As String) As Boolean
-        Dim g As String = SilaAgentEntityScoring.Normalize(given)
-        Dim a As String = SilaAgentEntityScoring.Normalize(actual)
+        Dim g As String = VelratoAgentEntityScoring.Normalize(given)
+        Dim a As String = VelratoAgentEntityScoring.Normalize(actual)
         ' An empty name after normalization never agrees, so a blank label cannot confirm an
         ' account.
         If g = "" OrElse a = "" Then Return False
         If a.Contains(g) OrElse g.Contains(a) Then Return True
         ' Containment in either direction is enough. Failing that, the similarity score must reach
         ' 0.6.
-        Return SilaAgentEntityScoring.Score(given, actual) >= 0.6D
+        Return VelratoAgentEntityScoring.Score(given, actual) >= 0.6D
     End Function
 
     ''' <summary>
@@ -366,7 +366,7 @@ Public NotInheritable Class SilaAgentCoreTools
                 ' Resolving by name alone requires every matching known entity to normalize to the
                 ' same single name. Two different names that both match leave the account
                 ' unresolved.
-                If namedAccounts.Select(Function(e) SilaAgentEntityScoring.Normalize(e.Name)).Distinct().ToList().Count = 1 Then
+                If namedAccounts.Select(Function(e) VelratoAgentEntityScoring.Normalize(e.Name)).Distinct().ToList().Count = 1 Then
                     picked = LookupAccountByLabel(namedAccounts(0).Name, namedAccounts(0).Id, ctx)
                 End If
             End If
@@ -401,7 +401,7 @@ Public NotInheritable Class SilaAgentCoreTools
             ' unchanged.
             Return named.Id.ToString(CultureInfo.InvariantCulture)
         End If
-        Dim codeText As String = SilaCanonicalTerms.NormalizeDigitsToWestern(typed)
+        Dim codeText As String = VelratoCanonicalTerms.NormalizeDigitsToWestern(typed)
         Dim id As Integer
         If codeText.All(Function(ch) Char.IsDigit(ch)) AndAlso
            Integer.TryParse(codeText, NumberStyles.Integer, CultureInfo.InvariantCulture, id) AndAlso id > 0 Then
@@ -456,11 +456,11 @@ Public NotInheritable Class SilaAgentCoreTools
 
     ' يطابق الاسم تامًا أو باحتواء فريد، لا بتشابه الألفاظ.
     Friend Shared Function EntityNameMatches(typed As String, entityName As String) As Boolean
-        Dim t As String = SilaAgentEntityScoring.Normalize(SilaTreeResolver.CleanNameTerm(typed))
-        Dim n As String = SilaAgentEntityScoring.Normalize(entityName)
+        Dim t As String = VelratoAgentEntityScoring.Normalize(SilaTreeResolver.CleanNameTerm(typed))
+        Dim n As String = VelratoAgentEntityScoring.Normalize(entityName)
         If t = "" OrElse n = "" Then Return False
         If t = n Then Return True
-        Return SilaAgentEntityScoring.IsUniqueContainment(t, n) OrElse SilaAgentEntityScoring.IsUniqueContainment(n, t)
+        Return VelratoAgentEntityScoring.IsUniqueContainment(t, n) OrElse VelratoAgentEntityScoring.IsUniqueContainment(n, t)
     End Function
 
     ''' <summary>
@@ -775,7 +775,7 @@ Public NotInheritable Class SilaAgentCoreTools
                     ' The structured journal draft needs both sides resolved. With only one side
                     ' known, the request falls through to the advisor.
                     If debitId > 0 AndAlso creditId > 0 Then
-                        handled = SilaJournalEntryService.TryProcessDraftWithAccounts(ctx.ChatId, text, debitId, creditId, ctx.LogContext, output)
+                        handled = VelratoJournalEntryService.TryProcessDraftWithAccounts(ctx.ChatId, text, debitId, creditId, ctx.LogContext, output)
                     End If
                 End If
                 journalStructured = handled
@@ -786,13 +786,13 @@ Public NotInheritable Class SilaAgentCoreTools
                     ' buttons. Otherwise the advisor's output is kept.
                     If web AndAlso output IsNot Nothing AndAlso output.ReplyMarkup Is Nothing Then
                         Dim structuredDraft As SilaProcessResult = Nothing
-                        If SilaJournalEntryService.TryProcessMessage(ctx.ChatId, text, ctx.LogContext, structuredDraft) AndAlso
+                        If VelratoJournalEntryService.TryProcessMessage(ctx.ChatId, text, ctx.LogContext, structuredDraft) AndAlso
                            structuredDraft IsNot Nothing AndAlso structuredDraft.ReplyMarkup IsNot Nothing Then
                             output = structuredDraft
                         End If
                     End If
                 End If
-                If Not handled Then handled = SilaJournalEntryService.TryProcessMessage(ctx.ChatId, text, ctx.LogContext, output)
+                If Not handled Then handled = VelratoJournalEntryService.TryProcessMessage(ctx.ChatId, text, ctx.LogContext, output)
             Case "inventory_count"
                 handled = SilaInventoryCountService.TryProcessMessage(ctx.ChatId, text, ctx.LogContext, output)
             Case Else
@@ -814,7 +814,7 @@ Public NotInheritable Class SilaAgentCoreTools
         ' The answer goes through the same message pipeline as sila_command, so the pending
         ' operation is picked up there from the chat. Any tables produced along the way are
         ' captured with the result.
-        Dim output As Tuple(Of SilaProcessResult, List(Of DataTable)) = Await SilaAgentDataCapture.RunAsync(Function() SilaAgentRuntime.RunLegacyAsync(Function() SilaAiOrchestrator.ProcessMessage(ctx.ChatId, answer, ctx.ResourceUse))).ConfigureAwait(False)
+        Dim output As Tuple(Of SilaProcessResult, List(Of DataTable)) = Await SilaAgentDataCapture.RunAsync(Function() VelratoAgentRuntime.RunLegacyAsync(Function() SilaAiOrchestrator.ProcessMessage(ctx.ChatId, answer, ctx.ResourceUse))).ConfigureAwait(False)
         Return SilaAgentToolResult.FromProcessResultWithData(output.Item1, output.Item2, "نتيجة متابعة العملية المعلّقة:", "")
     End Function
 
@@ -822,7 +822,7 @@ Public NotInheritable Class SilaAgentCoreTools
         Dim text As String = SilaAgentText.Str(args, "text")
         ' An empty argument falls back to the user's own message.
         If text = "" Then text = ctx.UserText
-        Dim output As Tuple(Of SilaProcessResult, List(Of DataTable)) = Await SilaAgentDataCapture.RunAsync(Function() SilaAgentRuntime.RunLegacyAsync(Function() SilaAiOrchestrator.ProcessMessage(ctx.ChatId, text, ctx.ResourceUse))).ConfigureAwait(False)
+        Dim output As Tuple(Of SilaProcessResult, List(Of DataTable)) = Await SilaAgentDataCapture.RunAsync(Function() VelratoAgentRuntime.RunLegacyAsync(Function() SilaAiOrchestrator.ProcessMessage(ctx.ChatId, text, ctx.ResourceUse))).ConfigureAwait(False)
         Return SilaAgentToolResult.FromProcessResultWithData(output.Item1, output.Item2, "", "")
     End Function
 

@@ -10,7 +10,7 @@ Public NotInheritable Class SilaAgentHospitalTools
         Dim list As New List(Of SilaAgentTool)()
         ' Shared by all three tools. Operations and nursing each add a check for their own table
         ' on top of it.
-        Dim hospitalAvailable As Func(Of SilaAgentToolContext, Boolean) = Function(ctx) SilaAgentCoreTools.SafeBool(Function() SilaModuleAccessService.ScopeAvailable("Hospital") AndAlso SilaAgentOperationsTools.TableExists("TblEwa"))
+        Dim hospitalAvailable As Func(Of SilaAgentToolContext, Boolean) = Function(ctx) SilaAgentCoreTools.SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("Hospital") AndAlso SilaAgentOperationsTools.TableExists("TblEwa"))
 
         list.Add(New SilaAgentTool() With {
             .Name = "hospital_inpatients",

@@ -38,7 +38,7 @@ Public NotInheritable Class SilaAgentOperationsTools
                     SilaAgentText.Prop("user", "string", "اسم المستخدم لتصفية الورديات (اختياري).", Nothing)
                 }).Concat(SilaAgentText.PeriodProps()), New String() {}),
             .AnyPermission = {"BarShiftAnalysis", "BarShiftArchive"},
-            .IsAvailable = Function(ctx) SilaAgentCoreTools.SafeBool(Function() SilaModuleAccessService.ScopeAvailable("Shifts") AndAlso TableExists("TblUserShift")),
+            .IsAvailable = Function(ctx) SilaAgentCoreTools.SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("Shifts") AndAlso TableExists("TblUserShift")),
             .Handler = Function(ctx, args) Task.FromResult(Shifts(ctx, args))
         })
 

@@ -103,7 +103,7 @@ Public NotInheritable Class SilaAgentReadonlySqlTool
     ''' other mode, including 0, hides the tool.
     ''' </summary>
     Private Shared Function IsAvailableFor(ctx As SilaAgentToolContext) As Boolean
-        Select Case SilaAiProviderSettings.ReadonlySqlMode
+        Select Case VelratoAiProviderSettings.ReadonlySqlMode
             Case 1
                 Return ctx.Session.GroupNo = 1
             Case 2
@@ -164,8 +164,8 @@ Public NotInheritable Class SilaAgentReadonlySqlTool
 
         ' Object names are extracted from the prepared text, which is also the text that is
         ' returned and executed.
-        Dim safe As String = SilaSqlPipeline.PrepareSafeSelectQuery(sql, Nothing, maxRows, 4, Nothing)
-        Dim objects As List(Of String) = SilaSqlPipeline.ExtractSqlObjects(safe)
+        Dim safe As String = VelratoSqlPipeline.PrepareSafeSelectQuery(sql, Nothing, maxRows, 4, Nothing)
+        Dim objects As List(Of String) = VelratoSqlPipeline.ExtractSqlObjects(safe)
         For Each objectName As String In objects
             ' This pass adds the exact-name web-contract check, which the identifier walk
             ' above does not apply.
@@ -265,7 +265,7 @@ Public NotInheritable Class SilaAgentReadonlySqlTool
         End Try
 
         ' Licence guard on the referenced tables.
-        Dim licenceDenial As String = SilaAiSqlLicence.Denial(referenced)
+        Dim licenceDenial As String = VelratoAiSqlLicence.Denial(referenced)
         If licenceDenial <> "" Then
             LogQuery(ctx, userSql, purpose, False, 0, licenceDenial)
             Return SilaAgentToolResult.Fail("رُفض الاستعلام: " & licenceDenial)
@@ -363,7 +363,7 @@ Public NotInheritable Class SilaAgentReadonlySqlTool
                 Return True
             End Try
         End If
-        If SilaAgentCoreTools.SafeBool(Function() SilaBranchSettings.IsEnabled()) AndAlso SilaTelegramAuthService.GetSecurityValue(ctx.Session, "ShowAllBranches", 1) = 0 Then
+        If SilaAgentCoreTools.SafeBool(Function() VelratoBranchSettings.IsEnabled()) AndAlso SilaTelegramAuthService.GetSecurityValue(ctx.Session, "ShowAllBranches", 1) = 0 Then
             Return True
         End If
         Return False
@@ -408,7 +408,7 @@ Public NotInheritable Class SilaAgentReadonlySqlTool
     Private Shared Function DocumentScopeFor(ctx As SilaAgentToolContext) As DocumentScope
         ' Branch-scoped users get no scope, so Validate refuses any document table they
         ' reference.
-        If SilaAgentCoreTools.SafeBool(Function() SilaBranchSettings.IsEnabled()) AndAlso SilaTelegramAuthService.GetSecurityValue(ctx.Session, "ShowAllBranches", 1) = 0 Then
+        If SilaAgentCoreTools.SafeBool(Function() VelratoBranchSettings.IsEnabled()) AndAlso SilaTelegramAuthService.GetSecurityValue(ctx.Session, "ShowAllBranches", 1) = 0 Then
             Return Nothing
         End If
         Dim scope As New DocumentScope()

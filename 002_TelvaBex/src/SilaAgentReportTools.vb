@@ -219,7 +219,7 @@ Public NotInheritable Class SilaAgentReportTools
         ' or one account's receipts. This must run before the generic receipt check below, so
         ' the narrowed key is the one that gets routed.
         If key = "rmove" AndAlso SilaAssistantGateway.IsWebTurn Then
-            Dim wants As String = SilaCanonicalTerms.NormalizeArabic(If(ctx Is Nothing, "", ctx.UserText))
+            Dim wants As String = VelratoCanonicalTerms.NormalizeArabic(If(ctx Is Nothing, "", ctx.UserText))
             If wants.Contains("قبض") OrElse wants.Contains("مقبوض") Then
                 key = "rqabd"
             ElseIf wants.Contains("صرف") OrElse wants.Contains("دفع") OrElse wants.Contains("مدفوع") Then
@@ -231,7 +231,7 @@ Public NotInheritable Class SilaAgentReportTools
         If SilaAssistantGateway.IsWebTurn Then
             Dim genericReceipt As JObject = GenericReceiptCatalogRequest(key, args)
             If genericReceipt IsNot Nothing Then
-                Return SilaAiCatalogReports.Execute(ctx, SilaAiEngine.TurnWebSession, genericReceipt)
+                Return SilaAiCatalogReports.Execute(ctx, VelratoAiEngine.TurnWebSession, genericReceipt)
             End If
         End If
         Dim card As String() = ReportCatalog.FirstOrDefault(Function(e) e(0) = key)
@@ -415,7 +415,7 @@ Public NotInheritable Class SilaAgentReportTools
 
     Private Shared Function RunMetric(ctx As SilaAgentToolContext, args As JObject) As SilaAgentToolResult
         Dim measure As String = SilaAgentText.Str(args, "measure").ToLowerInvariant()
-        Dim def As SilaMetricDefinition = SilaBusinessMetricsCatalog.GetDefinition(measure)
+        Dim def As SilaMetricDefinition = VelratoBusinessMetricsCatalog.GetDefinition(measure)
         If def Is Nothing Then Return SilaAgentToolResult.Fail("مقياس غير معروف: " & measure)
         Dim accountText As String = SilaAgentText.Str(args, "account")
         Dim itemText As String = SilaAgentText.Str(args, "item")

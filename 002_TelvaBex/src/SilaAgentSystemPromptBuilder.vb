@@ -32,7 +32,7 @@ Public NotInheritable Class SilaAgentSystemPromptBuilder
 
         ' سياق الشركة يُضاف على قناة الويب فقط.
         If web Then
-            Dim company As String = SilaAgentCompanyContext.Lines(s)
+            Dim company As String = VelratoAgentCompanyContext.Lines(s)
             ' In Visual Basic, Nothing compares equal to "", so a Nothing result is treated like
             ' an empty one and the heading is skipped.
             If company <> "" Then
@@ -106,7 +106,7 @@ Public NotInheritable Class SilaAgentSystemPromptBuilder
 
         ' العملية المعلّقة لهذه المحادثة، إن وُجدت.
         If web AndAlso context IsNot Nothing Then
-            Dim pending As String = SilaAgentCompanyContext.PendingDescription(context.ChatId)
+            Dim pending As String = VelratoAgentCompanyContext.PendingDescription(context.ChatId)
             ' As with the company text, Nothing and "" both mean there is no pending operation.
             If pending <> "" Then
                 sb.AppendLine()
@@ -117,7 +117,7 @@ Public NotInheritable Class SilaAgentSystemPromptBuilder
 
         ' The assembled text is trimmed to drop the trailing blank line. Without a context, 0 is
         ' passed as the chat id.
-        Return SilaAiChannelText.ForChannel(If(context Is Nothing, 0L, context.ChatId), sb.ToString.Trim)
+        Return VelratoAiChannelText.ForChannel(If(context Is Nothing, 0L, context.ChatId), sb.ToString.Trim)
     End Function
 
     ' الاسم البشري للكيان المحسوم كما يعرضه النظام («حساب»، «مركز تكلفة»…).

@@ -196,10 +196,10 @@ Public NotInheritable Class SilaAgentText
         If SilaAssistantGateway.IsWebTurn Then
             ' In a web turn, a value column the policy rejects is dropped. Statements then
             ' fall back to debit and credit totals.
-            If valueCol IsNot Nothing AndAlso Not SilaAgentColumnPolicy.IsSummable(table, valueCol) Then valueCol = Nothing
-            If valueCol Is Nothing AndAlso SilaAgentColumnPolicy.IsStatement(table) Then
-                debitCol = SilaAgentColumnPolicy.DebitColumn(table)
-                creditCol = SilaAgentColumnPolicy.CreditColumn(table)
+            If valueCol IsNot Nothing AndAlso Not VelratoAgentColumnPolicy.IsSummable(table, valueCol) Then valueCol = Nothing
+            If valueCol Is Nothing AndAlso VelratoAgentColumnPolicy.IsStatement(table) Then
+                debitCol = VelratoAgentColumnPolicy.DebitColumn(table)
+                creditCol = VelratoAgentColumnPolicy.CreditColumn(table)
             End If
         End If
         Dim planDebitByMonth As New Dictionary(Of String, Decimal)(StringComparer.Ordinal)
@@ -273,7 +273,7 @@ Public NotInheritable Class SilaAgentText
                 ' substrings for "num" and "رقم". For example, "InvoiceNo" and "ItemNumber"
                 ' are left out.
                 If nm.EndsWith("id") OrElse nm.EndsWith("no") OrElse nm.Contains("num") OrElse nm.Contains("رقم") Then Continue For
-                If SilaAssistantGateway.IsWebTurn AndAlso Not SilaAgentColumnPolicy.IsSummable(table, c) Then Continue For
+                If SilaAssistantGateway.IsWebTurn AndAlso Not VelratoAgentColumnPolicy.IsSummable(table, c) Then Continue For
                 Dim total As Decimal = 0D
                 For Each r As DataRow In table.Rows
                     If r(c) IsNot DBNull.Value Then total += Convert.ToDecimal(r(c), CultureInfo.InvariantCulture)
@@ -293,7 +293,7 @@ Public NotInheritable Class SilaAgentText
         For Each c As DataColumn In table.Columns
             ' Unlike NumericTotals, the summable policy applies here in every turn, and values
             ' that fail to convert are skipped.
-            If SilaAgentColumnPolicy.IsSummable(table, c) Then
+            If VelratoAgentColumnPolicy.IsSummable(table, c) Then
                 Dim total As Decimal = 0D
                 For Each r As DataRow In table.Rows
                     If r(c) IsNot DBNull.Value Then

@@ -111,9 +111,9 @@ Public Class SilaAgentToolResult
                 ' حالة الكشف الفردي تُقرأ من شكل الجدول نفسه.
                 Dim spot As SilaAgentCommitments = If(SilaAssistantGateway.IsWebTurn, SilaAgentCommitments.Current, Nothing)
                 If SilaAssistantGateway.IsWebTurn Then
-                    Dim st = SilaAgentColumnPolicy.Summarize(t)
+                    Dim st = VelratoAgentColumnPolicy.Summarize(t)
                     If Not st Is Nothing Then
-                        sb.AppendLine(SilaAgentColumnPolicy.DescribeStatement(st))
+                        sb.AppendLine(VelratoAgentColumnPolicy.DescribeStatement(st))
                         If Not spot Is Nothing Then
                             spot.AddStatementCard(st.Account, st.FromDate, st.ToDate,
                                                   st.Opening, st.Debit, st.Credit, st.Closing, st.Movements)

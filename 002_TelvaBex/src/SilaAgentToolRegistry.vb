@@ -90,7 +90,7 @@ Public NotInheritable Class SilaAgentToolRegistry
         collected.AddRange(SilaAgentCoreTools.Create())
         collected.AddRange(SilaAgentReportTools.Create())
         collected.AddRange(SilaAgentAccountingTools.Create())
-        collected.AddRange(SilaAgentDimensionTools.Create())
+        collected.AddRange(VelratoAgentDimensionTools.Create())
         collected.AddRange(SilaAgentOperationsTools.Create())
         collected.AddRange(SilaAgentHospitalTools.Create())
         collected.AddRange(SilaAgentActivityTools.Create())

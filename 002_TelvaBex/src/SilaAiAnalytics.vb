@@ -308,7 +308,7 @@ Public NotInheritable Class SilaAiAnalytics
         ' Inventory module.
         Dim scope = If(area = "sales", "Invoices", "Inventory")
         Try
-            If Not SilaModuleAccessService.ScopeAvailable(scope) Then Return "ترخيص الشركة لا يشمل هذا التحليل."
+            If Not VelratoModuleAccessService.ScopeAvailable(scope) Then Return "ترخيص الشركة لا يشمل هذا التحليل."
         Catch
             Return "تعذر التحقق من الترخيص."
         End Try
@@ -353,7 +353,7 @@ Public NotInheritable Class SilaAiAnalytics
                     "SELECT h.ItemID K, MAX(ISNULL(i.ItemName,h.ItemName)) Name, SUM(salesLine.SalesBase-salesLine.DiscountBase) Amount, SUM(CASE WHEN s.DocumentType=1 THEN 1 ELSE -1 END*ISNULL(h.Kmia,0)) Qty " &
                       "FROM dbo.TblFatora f JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType " &
                       "JOIN dbo.TblFatoraHaraka h ON h.FatoraID=f.FatoraID AND h.DocumentType=f.DocumentType " &
-                      "LEFT JOIN dbo.TblItem i ON i.ItemID=h.ItemID" & SilaInvoiceProfitCalculationService.BuildSalesLineAllocationApply("f", "h", "salesLine") &
+                      "LEFT JOIN dbo.TblItem i ON i.ItemID=h.ItemID" & VelratoInvoiceProfitCalculationService.BuildSalesLineAllocationApply("f", "h", "salesLine") &
                       " WHERE s.DocumentType IN (1,3) AND ISNULL(h.HideRow,0)<>1 AND ISNULL(f.Del,0)<>1 AND ISNULL(f.DocumentWait,1)<>1 AND f.DocumentDate>=@from AND f.DocumentDate<DATEADD(day,1,@to)" & scope &
                       " GROUP BY h.ItemID",
                     "SELECT f.TreeID K, MAX(ISNULL(t.TreeName,N'')) Name, SUM(CASE WHEN s.DocumentType=1 THEN 1 ELSE -1 END*ISNULL(f.FatoraAlsafy,0)) Amount, " &
@@ -378,7 +378,7 @@ Public NotInheritable Class SilaAiAnalytics
                     "SUM(profitLine.SalesBase-profitLine.DiscountBase) Amount, SUM(profitLine.CostBase) Cost, SUM(profitLine.CommissionBase) Commission, SUM(profitLine.MarginBase) Profit " &
                     "FROM dbo.TblFatora f JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType " &
                     "JOIN dbo.TblFatoraHaraka h ON h.FatoraID=f.FatoraID AND h.DocumentType=f.DocumentType " &
-                    "LEFT JOIN dbo.TblItem i ON i.ItemID=h.ItemID" & SilaInvoiceProfitCalculationService.BuildLineAllocationApply("f", "h", "profitLine") &
+                    "LEFT JOIN dbo.TblItem i ON i.ItemID=h.ItemID" & VelratoInvoiceProfitCalculationService.BuildLineAllocationApply("f", "h", "profitLine") &
                     " WHERE s.DocumentType IN (1,3) AND ISNULL(h.HideRow,0)<>1 AND ISNULL(f.Del,0)<>1 AND ISNULL(f.DocumentWait,1)<>1 AND f.DocumentDate>=@from AND f.DocumentDate<DATEADD(day,1,@to)" & scope &
                     " GROUP BY h.ItemID) SELECT TOP (301) Name AS [الصنف], Qty AS [الكمية], Amount AS [صافي المبيعات], Cost AS [التكلفة], Commission AS [العمولات], Profit AS [الربح], " &
                     "CAST(100.0*Profit/NULLIF(Amount,0) AS decimal(9,2)) AS [هامش الربح ٪] FROM x WHERE Amount<>0 ORDER BY Profit DESC"

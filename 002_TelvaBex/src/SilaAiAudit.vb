@@ -31,7 +31,7 @@ Public NotInheritable Class SilaAiAudit
   ''' </summary>
   Private Shared Function Allowed(ctx As SilaAgentToolContext) As Boolean
     Try
-      If Not SilaModuleAccessService.ScopeAvailable("Accounting") Then Return False
+      If Not VelratoModuleAccessService.ScopeAvailable("Accounting") Then Return False
     Catch
       Return False
     End Try

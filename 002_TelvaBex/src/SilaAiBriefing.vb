@@ -243,7 +243,7 @@ Public NotInheritable Class SilaAiBriefing
     Public Shared Function InUserContext(userNo As Integer,
                                          work As Func(Of SilaAgentToolContext, Boolean)) As Boolean
         If Not SilaTelegramAccessGuard.StillAllowedForWeb(userNo) Then Return False
-        Dim chatId As Long = SilaAiChannelPolicy.ChatIdForWebUser(userNo)
+        Dim chatId As Long = VelratoAiChannelPolicy.ChatIdForWebUser(userNo)
         Dim log As SilaAiLogContext = SilaAiRuntimeLogger.CreateContext(chatId, "", "web_service", "")
         Dim licenseWork As SilaLicenseWork = SilaActivationRuntime.CaptureLicenseWork()
         Dim session As SilaTelegramAuthSession = SilaTelegramAuthService.OpenTrustedWebSession(chatId, userNo, licenseWork, log)
@@ -260,7 +260,7 @@ Public NotInheritable Class SilaAiBriefing
     ''' <summary>Writes reminder+message in one transaction and returns the
     ''' assistant TblTelegramMessage.ID (the reminder's SourceID).</summary>
     Friend Shared Function Deliver(connectionString As String, userNo As Integer, kind As String, title As String, alert As String, text As String) As Long
-        Dim chatId As Long = SilaAiChannelPolicy.ChatIdForWebUser(userNo)
+        Dim chatId As Long = VelratoAiChannelPolicy.ChatIdForWebUser(userNo)
         ' The request id is new for every delivery and doubles as the reminder's SourceStamp.
         Dim requestId As String = "notice-" & Guid.NewGuid().ToString("N")
 
@@ -317,7 +317,7 @@ SELECT @id;", con, tx)
             "WHERE m.MessageID=@id AND m.Role=N'assistant' AND ISNULL(m.Del,0)=0 AND v.ChatId=@chat AND v.UserNo=@user", con, tx)
             Using adapter As New SqlDataAdapter(cmd)
                 cmd.Parameters.Add("@id", SqlDbType.BigInt).Value = messageId
-                cmd.Parameters.Add("@chat", SqlDbType.BigInt).Value = SilaAiChannelPolicy.ChatIdForWebUser(CInt(recipient))
+                cmd.Parameters.Add("@chat", SqlDbType.BigInt).Value = VelratoAiChannelPolicy.ChatIdForWebUser(CInt(recipient))
                 cmd.Parameters.Add("@user", SqlDbType.Int).Value = CInt(recipient)
                 adapter.Fill(ownerRows)
             End Using

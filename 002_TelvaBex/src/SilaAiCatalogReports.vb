@@ -35,7 +35,7 @@ Public NotInheritable Class SilaAiCatalogReports
     ''' at the end. Only SilaWebRejection is turned into a message; other exceptions propagate.
     ''' </summary>
     Private Shared Function Run(ctx As SilaAgentToolContext, args As JObject) As SilaAgentToolResult
-        Dim session = SilaAiEngine.TurnWebSession
+        Dim session = VelratoAiEngine.TurnWebSession
         If session = Guid.Empty Then
             Return SilaAgentToolResult.Fail("تقارير الكتالوج تعمل من سيلا ويب (جلسة دخول فعّالة).")
         End If

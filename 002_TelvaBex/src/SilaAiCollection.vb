@@ -125,7 +125,7 @@ Public NotInheritable Class SilaAiCollection
             Return SilaAgentToolResult.Text("NO_ROWS: لا عملاء متأخرين أكثر من " & days.ToString(CultureInfo.InvariantCulture) &
                 " يومًا حسب تقرير الاستحقاق الأصلي. لم تُجهَّز حملة.", 0)
         End If
-        If SilaAiEngine.TurnWebSession = Guid.Empty Then Return SilaAgentToolResult.Fail("يلزم سياق ويب موثق لتجهيز الإرسال.")
+        If VelratoAiEngine.TurnWebSession = Guid.Empty Then Return SilaAgentToolResult.Fail("يلزم سياق ويب موثق لتجهيز الإرسال.")
         ' Only rows with a phone are materialized. The returned object replaces the row outright,
         ' and later steps read message_text and financial_request_id from it. Any failure returns
         ' before Save, so the previous draft stays as it was.
@@ -133,10 +133,10 @@ Public NotInheritable Class SilaAiCollection
             If list(index).Value(Of String)("phone") <> "" Then
                 Try
                     list(index) = SilaWebRequests.PrepareCollectionFinancialMessage(
-                        ctx.ConnectionString, SilaAiEngine.TurnWebSession, ctx.Session.UserNo,
+                        ctx.ConnectionString, VelratoAiEngine.TurnWebSession, ctx.Session.UserNo,
                         list(index).Value(Of Long)("account_id"), days, If(message = "", DefaultTemplate(), message))
                 Catch ex As Exception
-                    SilaFailureDiagnostics.Capture(ex, "AiCollection.Materialize", "", Nothing)
+                    VelratoFailureDiagnostics.Capture(ex, "AiCollection.Materialize", "", Nothing)
                     Return SilaAgentToolResult.Fail("تعذر تثبيت الاستحقاق وكشف الحساب للحملة من قراءة أصلية كاملة؛ لم يُرسل شيء ولم تُستبدل الحملة السابقة.")
                 End Try
             End If
@@ -146,7 +146,7 @@ Public NotInheritable Class SilaAiCollection
             {"recipients", New JArray(list)}}
         Dim entry = New SilaAiPendingDraftStore.Entry With {
             .DraftId = Guid.NewGuid(), .ChatId = ctx.ChatId, .UserNo = ctx.Session.UserNo,
-            .WebSessionId = SilaAiEngine.TurnWebSession, .Batch = batch}
+            .WebSessionId = VelratoAiEngine.TurnWebSession, .Batch = batch}
         entry.Summary = "حملة تحصيل " & list.Count.ToString(CultureInfo.InvariantCulture) & " عميل"
         ' Passing the previous draft id makes Save replace that draft. Guid.Empty stores a new
         ' one.
@@ -190,7 +190,7 @@ Public NotInheritable Class SilaAiCollection
 
     Friend Shared Function Overdue(ctx As SilaAgentToolContext, days As Integer, minAmount As Decimal,
                                limit As Integer, onlyAccount As Long?) As List(Of JObject)
-        If ctx Is Nothing OrElse ctx.Session Is Nothing OrElse SilaAiEngine.TurnWebSession = Guid.Empty Then
+        If ctx Is Nothing OrElse ctx.Session Is Nothing OrElse VelratoAiEngine.TurnWebSession = Guid.Empty Then
             Throw New InvalidOperationException("يلزم سياق حسابات ويب موثق لقراءة الاستحقاق الأصلي.")
         End If
         Dim connection = ctx.ConnectionString
@@ -207,7 +207,7 @@ Public NotInheritable Class SilaAiCollection
             0, 0, 0, True, False, "", "العملة الأساسية", True,
             Date.Today.AddDays(-days), Date.Today, 1, False)
         Dim report = SilaScopedAccountBalance.ReadWebAccountReport(
-            connection, SilaAiEngine.TurnWebSession, ctx.Session.UserNo, selection, "accounting.customerdebts", debtors, Nothing, Nothing)
+            connection, VelratoAiEngine.TurnWebSession, ctx.Session.UserNo, selection, "accounting.customerdebts", debtors, Nothing, Nothing)
         ' An incomplete report throws rather than yielding a partial debtor list.
         If Not report.Ready OrElse Not report.AllComplete Then
             Throw New InvalidOperationException("تعذر تثبيت الاستحقاق من تقرير أرصدة الحسابات الأصلي.")
@@ -259,9 +259,9 @@ Public NotInheritable Class SilaAiCollection
     ''' number and one that fails to normalize.
     ''' </summary>
     Private Shared Function Phone(country As String, mobile As String) As String
-        If SilaWhatsAppE164.IsMissingAccountPhone(country, mobile) Then Return ""
+        If VelratoWhatsAppE164.IsMissingAccountPhone(country, mobile) Then Return ""
         Try
-            Return SilaWhatsAppE164.Normalize(SilaWhatsAppCenterPresenter.NormalizePhone(country, mobile))
+            Return VelratoWhatsAppE164.Normalize(SilaWhatsAppCenterPresenter.NormalizePhone(country, mobile))
         Catch
             Return ""
         End Try
@@ -309,7 +309,7 @@ Public NotInheritable Class SilaAiCollection
         If denial <> "" Then Return SilaProcessResult.CreateFailure(denial, "")
         ' The click must come from the same web session that materialized the statements. An empty
         ' stored session is rejected as well.
-        If entry.WebSessionId = Guid.Empty OrElse entry.WebSessionId <> SilaAiEngine.TurnWebSession Then
+        If entry.WebSessionId = Guid.Empty OrElse entry.WebSessionId <> VelratoAiEngine.TurnWebSession Then
             Return SilaProcessResult.CreateFailure("تغيرت جلسة الحملة؛ جهزها من جديد.", "")
         End If
         Dim connection = SilaSqlExecutor.GetConnectionString()
@@ -337,7 +337,7 @@ Public NotInheritable Class SilaAiCollection
                 detail.AppendLine("- «" & name & "»: واتساب غير مهيأ على الجهاز الرئيسي؛ توقف تجهيز بقية الدفعة.")
                 Exit For
             Catch ex As Exception
-                SilaFailureDiagnostics.Capture(ex, "AiCollection.Enqueue", "", Nothing)
+                VelratoFailureDiagnostics.Capture(ex, "AiCollection.Enqueue", "", Nothing)
                 detail.AppendLine("- «" & name & "»: تعذر الإرسال؛ لم تتغير الرسالة والكشف المحفوظان.")
             End Try
         Next

@@ -95,7 +95,7 @@ Public NotInheritable Class SilaAiDocumentSender
                 .Channel = channel,
                 .Family = family,
                 .Message = SilaAgentText.Truncate(SilaAgentText.Str(args, "message"), 600),
-                .WebSessionId = SilaAiEngine.TurnWebSession,
+                .WebSessionId = VelratoAiEngine.TurnWebSession,
                 .ExplicitSend = HasExplicitSendIntent(ctx.UserText)
             }
 
@@ -128,7 +128,7 @@ Public NotInheritable Class SilaAiDocumentSender
         End If
 
         ' يُربط الإرسال بالدورة الحالية لا بجلسة قديمة.
-        If SilaAssistantGateway.IsWebTurn Then p.WebSessionId = SilaAiEngine.TurnWebSession
+        If SilaAssistantGateway.IsWebTurn Then p.WebSessionId = VelratoAiEngine.TurnWebSession
 
         Dim acct = AccountRow(p.AccountId)
         If acct Is Nothing Then Return SilaAgentToolResult.Fail("حساب المستلم غير موجود أو محذوف.")
@@ -138,7 +138,7 @@ Public NotInheritable Class SilaAiDocumentSender
         Dim mob = Convert.ToString(acct("MobileNo"), CultureInfo.InvariantCulture)
         Dim typed = PhoneDigits(SilaAgentText.Str(args, "phone"))
 
-        Dim missing = SilaWhatsAppE164.IsMissingAccountPhone(cc, mob)
+        Dim missing = VelratoWhatsAppE164.IsMissingAccountPhone(cc, mob)
         p.PhoneWasMissing = missing
         p.SavePhone = False
         Dim note = ""
@@ -174,7 +174,7 @@ Public NotInheritable Class SilaAiDocumentSender
             savePhoneWasDenied = Not p.SavePhone
             Try
                 ' A typed local number is read as Libyan: "218" is the default country code.
-                p.RecipientE164 = SilaWhatsAppE164.Normalize(SilaWhatsAppCenterPresenter.NormalizePhone("218", typed))
+                p.RecipientE164 = VelratoWhatsAppE164.Normalize(SilaWhatsAppCenterPresenter.NormalizePhone("218", typed))
             Catch
                 Return SilaAgentToolResult.Fail("الرقم «" & SilaAgentText.Truncate(typed, 30) & "» غير صالح. اطلب من المستخدم رقمًا صحيحًا (مثل 0912345678 أو +218912345678).")
             End Try
@@ -183,7 +183,7 @@ Public NotInheritable Class SilaAiDocumentSender
             End If
         Else
             Try
-                p.RecipientE164 = SilaWhatsAppE164.Normalize(SilaWhatsAppCenterPresenter.NormalizePhone(cc, mob))
+                p.RecipientE164 = VelratoWhatsAppE164.Normalize(SilaWhatsAppCenterPresenter.NormalizePhone(cc, mob))
             Catch
                 Return SilaAgentToolResult.Fail("رقم الهاتف في بطاقة «" & p.AccountName & "» غير صالح. صحّحه من بطاقة الحساب ثم أعد الطلب.")
             End Try
@@ -492,7 +492,7 @@ Public NotInheritable Class SilaAiDocumentSender
     Private Shared Function DefaultMessage(p As Pending) As String
         Dim company = ""
         Try
-            company = Convert.ToString(SilaReadOnlyDataLoader.GetCachedScalar("TblInfo.Titel", "SELECT Titel FROM TblInfo", 30), CultureInfo.InvariantCulture).Trim()
+            company = Convert.ToString(VelratoReadOnlyDataLoader.GetCachedScalar("TblInfo.Titel", "SELECT Titel FROM TblInfo", 30), CultureInfo.InvariantCulture).Trim()
         Catch
         End Try
         Dim body = "السيد " & p.AccountName & "، " &
@@ -506,7 +506,7 @@ Public NotInheritable Class SilaAiDocumentSender
     ''' </summary>
     Private Shared Function SamePhone(typed As String, e164 As String) As Boolean
         Try
-            Return String.Equals(SilaWhatsAppE164.Normalize(SilaWhatsAppCenterPresenter.NormalizePhone("218", PhoneDigits(typed))), e164, StringComparison.Ordinal)
+            Return String.Equals(VelratoWhatsAppE164.Normalize(SilaWhatsAppCenterPresenter.NormalizePhone("218", PhoneDigits(typed))), e164, StringComparison.Ordinal)
         Catch
             Return False
         End Try
@@ -670,8 +670,8 @@ Public NotInheritable Class SilaAiDocumentSender
         If account.Count <> 1 Then Throw New SilaWebRejection("WEB_ACCOUNT_UNAVAILABLE")
         Dim countryCode = Convert.ToString(account(0)("ContCode"), CultureInfo.InvariantCulture)
         Dim mobile = Convert.ToString(account(0)("MobileNo"), CultureInfo.InvariantCulture)
-        If Not SilaWhatsAppE164.IsMissingAccountPhone(countryCode, mobile) AndAlso
-           SilaWhatsAppE164.Normalize(SilaWhatsAppCenterPresenter.NormalizePhone(countryCode, mobile)) <> p.RecipientE164 Then
+        If Not VelratoWhatsAppE164.IsMissingAccountPhone(countryCode, mobile) AndAlso
+           VelratoWhatsAppE164.Normalize(SilaWhatsAppCenterPresenter.NormalizePhone(countryCode, mobile)) <> p.RecipientE164 Then
             Throw New SilaWebRejection("WEB_REQUEST_CONFLICT")
         End If
     End Sub
@@ -727,7 +727,7 @@ Public NotInheritable Class SilaAiDocumentSender
             .Succeeded = result.Succeeded,
             .UserFacing = result,
             .StopLoop = True,
-            .TextForModel = SilaAgentRuntime.PlainTextKeepingLines(If(result.MessageText, "")),
+            .TextForModel = VelratoAgentRuntime.PlainTextKeepingLines(If(result.MessageText, "")),
             .RowCount = If(result.Succeeded, 1, 0)}
     End Function
 
@@ -789,7 +789,7 @@ Public NotInheritable Class SilaAiDocumentSender
         If p.WaitingForPhone OrElse String.IsNullOrWhiteSpace(p.RecipientE164) Then Return SilaProcessResult.CreateFailure("رقم المستلم لم يكتمل بعد.", "")
 
         ' ربط الطلب بالدورة الحالية، ثم إعادة فحص صلاحية القناة.
-        If SilaAssistantGateway.IsWebTurn Then p.WebSessionId = SilaAiEngine.TurnWebSession
+        If SilaAssistantGateway.IsWebTurn Then p.WebSessionId = VelratoAiEngine.TurnWebSession
 
         Dim denied = ChannelDenial(session, p.Channel)
         If denied <> "" Then Return SilaProcessResult.CreateFailure(denied, "")
@@ -862,7 +862,7 @@ Public NotInheritable Class SilaAiDocumentSender
             job = repository.Enqueue(New SilaWhatsAppEnqueueRequest With {
                 .RequestId = Guid.Parse(p.Token), .RecipientE164 = p.RecipientE164, .Text = p.Message,
                 .MessageKind = SilaWhatsAppCenterPresenter.MessageKindForAttachment(attachment), .SourceKind = SourceKind(p),
-                .SourceId = SourceIdentity(p), .CreatingDeviceFingerprint = SilaWhatsAppRuntimeComposition.CurrentDeviceFingerprint(), .UserId = p.UserNo,
+                .SourceId = SourceIdentity(p), .CreatingDeviceFingerprint = VelratoWhatsAppRuntimeComposition.CurrentDeviceFingerprint(), .UserId = p.UserNo,
                 .AccountPhoneToSaveId = If(p.SavePhone, p.AccountId, CType(Nothing, Long?)),
                 .Attachment = attachment})
         Catch ex As InvalidOperationException When ex.Message = "SILA_WHATSAPP_REQUEST_ID_CONFLICT"
@@ -903,7 +903,7 @@ Public NotInheritable Class SilaAiDocumentSender
 
     Private Shared Function SaveMissingPhone(connectionString As String, p As Pending) As Boolean
         Dim cc = "", mob = ""
-        SilaWhatsAppE164.ToAccountFields(p.RecipientE164, cc, mob)
+        VelratoWhatsAppE164.ToAccountFields(p.RecipientE164, cc, mob)
         ' EditDate and EditTime use local server time, split into date and time-of-day.
         Dim editDate = DateTime.Now
         Using c As New SqlConnection(connectionString)

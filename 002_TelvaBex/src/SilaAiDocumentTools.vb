@@ -61,7 +61,7 @@ Public NotInheritable Class SilaAiDocumentTools
         Dim docSchema As JObject = New JObject(
             New JProperty("type", "object"),
             New JProperty("properties", New JObject(
-                New JProperty("kind", New JObject(New JProperty("type", "string"), New JProperty("enum", New JArray(SilaAiDocumentRegistry.All.Select(Function(k) CObj(k.Kind)).ToArray())))),
+                New JProperty("kind", New JObject(New JProperty("type", "string"), New JProperty("enum", New JArray(VelratoAiDocumentRegistry.All.Select(Function(k) CObj(k.Kind)).ToArray())))),
                 New JProperty("sheet_id", New JObject(New JProperty("type", "integer"), New JProperty("description", "الدفتر (اختياري؛ إن كان للمستخدم أكثر من دفتر للنوع تعيد الأداة الخيارات)."))),
                 New JProperty("account_id", New JObject(New JProperty("type", "integer"), New JProperty("description", "قبض/دفع: حساب العميل أو المورد أو المصروف (من find_account)."))),
                 New JProperty("cash_account_id", New JObject(New JProperty("type", "integer"), New JProperty("description", "الخزينة أو المصرف (اختياري؛ فارغ = خزينة المستخدم). للتحويل: الخزينة المستلمة."))),
@@ -100,7 +100,7 @@ Public NotInheritable Class SilaAiDocumentTools
         Return New SilaAgentTool With {
             .Name = "draft_documents",
             .Description = "يجهّز مستندًا أو عدة مستندات سيلا دفعة واحدة (من نص أو صورة قائمة أو رسالة صوتية): " _
-                & String.Join("، ", SilaAiDocumentRegistry.All.Where(Function(k) k.Supported).Select(Function(k) k.Kind & " (" & k.Name & ")")) _
+                & String.Join("، ", VelratoAiDocumentRegistry.All.Where(Function(k) k.Supported).Select(Function(k) k.Kind & " (" & k.Name & ")")) _
                 & ". احسم كل حساب برقمه أولًا (find_account) وكل صنف (find_item) ثم ضع كل المستندات في نداء واحد. " _
                 & "أسعار الأصناف يضعها سيلا كما في الشاشة؛ لا تكتب price إلا إن ذكره المستخدم. " _
                 & "تعرض الأداة بطاقة مراجعة واحدة بأزرار «حفظ واعتماد الكل» و«حفظ الكل معلّقًا» و«إلغاء»؛ " _
@@ -188,11 +188,11 @@ Public NotInheritable Class SilaAiDocumentTools
     End Function
 
     Private Shared Function Draft(ctx As SilaAgentToolContext, args As JObject) As SilaAgentToolResult
-        If Not SilaAiDocumentRegistry.DocumentModeOn() Then
+        If Not VelratoAiDocumentRegistry.DocumentModeOn() Then
             Return SilaAgentToolResult.Fail("حفظ المستندات واعتمادها من سيلا AI مطفأ في هذه الشركة (إعداد الدعم). استعمل draft_document للمسودة المعلّقة.")
         End If
         ' يتطلب جلسة سيلا ويب فعّالة
-        Dim webSession As Guid = SilaAiEngine.TurnWebSession
+        Dim webSession As Guid = VelratoAiEngine.TurnWebSession
         ' Guid.Empty means there is no active web session. The session id is stored with the
         ' draft, and every later write goes through it.
         If webSession = Guid.Empty Then
@@ -215,7 +215,7 @@ Public NotInheritable Class SilaAiDocumentTools
             index += 1
             Dim d As JObject = TryCast(tok, JObject)
             If d Is Nothing Then Return SilaAgentToolResult.Fail("المستند " & index.ToString(CultureInfo.InvariantCulture) & " ليس كائنًا.")
-            Dim kind As VelratoAiDocKind = SilaAiDocumentRegistry.Find(SilaAgentText.Str(d, "kind"))
+            Dim kind As VelratoAiDocKind = VelratoAiDocumentRegistry.Find(SilaAgentText.Str(d, "kind"))
             If kind Is Nothing Then Return SilaAgentToolResult.Fail("المستند " & index.ToString(CultureInfo.InvariantCulture) & ": نوع غير معروف «" & SilaAgentText.Str(d, "kind") & "».")
             If Not kind.Supported Then Return SilaAgentToolResult.Fail("المستند " & index.ToString(CultureInfo.InvariantCulture) & " («" & kind.Name & "»): " & kind.Reason)
             Dim row As New JObject From {{"index", index}, {"kind", kind.Kind}, {"source_ref", SilaAgentText.Str(d, "source_ref")}}
@@ -261,10 +261,10 @@ Public NotInheritable Class SilaAiDocumentTools
             Dim warnings As New JArray()
             ' can_create and can_approve are snapshots for the card and the direct-save decision.
             ' Execute checks permissions again at the time of saving.
-            Dim createDenial As String = SilaAiDocumentRegistry.CreateDenial(ctx.Session, kind)
+            Dim createDenial As String = VelratoAiDocumentRegistry.CreateDenial(ctx.Session, kind)
             If createDenial <> "" Then warnings.Add(createDenial)
             row("can_create") = (createDenial = "")
-            row("can_approve") = (createDenial = "" AndAlso (kind.PostedOnSave OrElse SilaAiDocumentRegistry.CanApprove(ctx.Session, kind)))
+            row("can_approve") = (createDenial = "" AndAlso (kind.PostedOnSave OrElse VelratoAiDocumentRegistry.CanApprove(ctx.Session, kind)))
             ' فاتورة مشتريات: رقم مورد مسجّل مسبقاً أو مكرر في الدفعة = تحذير صريح
             Dim lineAccount As Long = SilaAgentText.Int(row, "account_id", 0L)
             ' Appending an empty string turns a missing number into an empty string.
@@ -283,7 +283,7 @@ Public NotInheritable Class SilaAiDocumentTools
                 warnings.Add("يُسجَّل بتاريخ اليوم (كما في سيلا ويب)، وتاريخ الورقة في البيان")
             ' قبض/دفع: تحذير من مستند مشابه حديث
             If lineAccount > 0 AndAlso (kind.DocumentType = 8 OrElse kind.DocumentType = 9) Then
-                Dim insight As String = SilaAiInsights.DraftWarning(ctx, lineAccount, CType(row, JToken).Value(Of Decimal)("amount"))
+                Dim insight As String = VelratoAiInsights.DraftWarning(ctx, lineAccount, CType(row, JToken).Value(Of Decimal)("amount"))
                 If insight <> "" Then warnings.Add("مستند مشابه حديث (قد يكون تكرارًا)")
                 ' The card shows a short warning, while the detailed insight text goes to the
                 ' model.
@@ -335,7 +335,7 @@ Public NotInheritable Class SilaAiDocumentTools
         Dim allCreatable As Boolean = rows.All(Function(r) CType(r, JToken).Value(Of Boolean)("can_create"))
         Dim allApprovable As Boolean = allCreatable AndAlso rows.All(Function(r) CType(r, JToken).Value(Of Boolean)("can_approve"))
         ' لا مستند في الدفعة يُعتمد تلقائيًّا عند حفظه (يُتاح «حفظ معلّقًا»).
-        Dim nonePostedOnSave As Boolean = rows.All(Function(r) Not SilaAiDocumentRegistry.Find(CType(r, JToken).Value(Of String)("kind")).PostedOnSave)
+        Dim nonePostedOnSave As Boolean = rows.All(Function(r) Not VelratoAiDocumentRegistry.Find(CType(r, JToken).Value(Of String)("kind")).PostedOnSave)
         ' A direct save needs three things: an explicit create wording, every document creatable,
         ' and no warning on any row. A request such as "create and approve" also needs every row
         ' approvable. Otherwise it falls through to the review card.
@@ -351,7 +351,7 @@ Public NotInheritable Class SilaAiDocumentTools
                     .UserFacing = directResult,
                     .StopLoop = Not directResult.Succeeded OrElse directResult.ReplyMarkup IsNot Nothing,
                     .RowCount = rows.Count,
-                    .TextForModel = SilaAgentRuntime.PlainTextKeepingLines(If(directResult.MessageText, ""))}
+                    .TextForModel = VelratoAgentRuntime.PlainTextKeepingLines(If(directResult.MessageText, ""))}
             End If
         End If
 
@@ -580,11 +580,11 @@ Public NotInheritable Class SilaAiDocumentTools
             Dim itemId As Integer = CType(item, JToken).Value(Of Integer)("item_id")
             ' A missing unit falls back to the item's default unit. The resolved unit is then
             ' written back into the line so that the later payload uses it.
-            Dim unitId As Integer = If(item("unit_id") Is Nothing, SilaAiInvoicePricing.DefaultUnit(cs, itemId), CType(item, JToken).Value(Of Integer)("unit_id"))
+            Dim unitId As Integer = If(item("unit_id") Is Nothing, VelratoAiInvoicePricing.DefaultUnit(cs, itemId), CType(item, JToken).Value(Of Integer)("unit_id"))
             If unitId <= 0 Then Return "الصنف " & itemId.ToString(CultureInfo.InvariantCulture) & " بلا وحدة صالحة."
             ' The price depends on the sheet, the account and the currency together, so the same
             ' item can be priced differently for another customer or book.
-            Dim line = SilaAiInvoicePricing.Resolve(cs, ctx.Session.UserNo, kind.DocumentType, CType(row, JToken).Value(Of Long)("sheet_id"), accountId, CType(row, JToken).Value(Of Integer)("currency_id"), itemId, unitId)
+            Dim line = VelratoAiInvoicePricing.Resolve(cs, ctx.Session.UserNo, kind.DocumentType, CType(row, JToken).Value(Of Long)("sheet_id"), accountId, CType(row, JToken).Value(Of Integer)("currency_id"), itemId, unitId)
             If line Is Nothing Then Return "الصنف " & itemId.ToString(CultureInfo.InvariantCulture) & " غير موجود أو وحدته غير صالحة (find_item)."
             item("unit_id") = unitId
             item("item_name") = line.ItemName
@@ -735,7 +735,7 @@ Public NotInheritable Class SilaAiDocumentTools
 
     Private Shared Function Summary(rows As JArray) As String
         Return String.Join("، ", rows.OfType(Of JObject)().Select(Function(r)
-                                                                      Dim kindName As String = SilaAiDocumentRegistry.Find(CType(r, JToken).Value(Of String)("kind")).Name
+                                                                      Dim kindName As String = VelratoAiDocumentRegistry.Find(CType(r, JToken).Value(Of String)("kind")).Name
                                                                       ' The summary shows the amount when there is one,
                                                                       ' otherwise the sum of the item totals, otherwise
                                                                       ' only the kind name.
@@ -802,7 +802,7 @@ Public NotInheritable Class SilaAiDocumentTools
             .UserFacing = result,
             .StopLoop = True,
             .RowCount = 1,
-            .TextForModel = If(result.Succeeded, "", "FAILED: ") & SilaAgentRuntime.PlainTextKeepingLines(If(result.MessageText, ""))}
+            .TextForModel = If(result.Succeeded, "", "FAILED: ") & VelratoAgentRuntime.PlainTextKeepingLines(If(result.MessageText, ""))}
     End Function
 
 #End Region
@@ -842,7 +842,7 @@ Public NotInheritable Class SilaAiDocumentTools
         If action <> "save" AndAlso action <> "approve" AndAlso action <> "confirm" AndAlso action <> "native_save" Then Return SilaProcessResult.CreateFailure("إجراء غير معروف.", "")
         ' The company switch is checked again at execution, since it may have been turned off
         ' after the card was shown.
-        If Not SilaAiDocumentRegistry.DocumentModeOn() Then Return SilaProcessResult.CreateFailure("حفظ المستندات من سيلا AI مطفأ في هذه الشركة.", "")
+        If Not VelratoAiDocumentRegistry.DocumentModeOn() Then Return SilaProcessResult.CreateFailure("حفظ المستندات من سيلا AI مطفأ في هذه الشركة.", "")
         ' «confirm» اعتماد بعد موافقة المستخدم على إعادة تقييم التكلفة؛ المستند المعتمد لا يُعاد اعتماده.
         Dim confirming As Boolean = (action = "confirm")
         Dim approving As Boolean = (action = "approve") OrElse confirming
@@ -855,7 +855,7 @@ Public NotInheritable Class SilaAiDocumentTools
             row("effect_id") = SilaAiWebDocumentRunner.StableEffectId(entry.DraftId, "line:" & CType(row, JToken).Value(Of Integer)("index").ToString(CultureInfo.InvariantCulture)).ToString("D")
             Dim rowState As String = CType(row, JToken).Value(Of String)("state") & ""
             Dim prefix As String = CType(row, JToken).Value(Of Integer)("index").ToString(CultureInfo.InvariantCulture) & ") "
-            Dim rowKind As VelratoAiDocKind = SilaAiDocumentRegistry.Find(CType(row, JToken).Value(Of String)("kind"))
+            Dim rowKind As VelratoAiDocKind = VelratoAiDocumentRegistry.Find(CType(row, JToken).Value(Of String)("kind"))
             ' الحفظ المباشر يعتمد ما يُعتمد عند حفظه في الشاشة
             Dim rowApprove As Boolean = approving OrElse (action = "native_save" AndAlso rowKind.PostedOnSave)
             ' This is true only for a confirm press on a manufacturing row that was saved and left
@@ -874,10 +874,10 @@ Public NotInheritable Class SilaAiDocumentTools
                 End If
             End If
             ' صلاحية الإنشاء والاعتماد كما في الشاشة
-            Dim rowDenial As String = SilaAiDocumentRegistry.CreateDenial(session, rowKind)
+            Dim rowDenial As String = VelratoAiDocumentRegistry.CreateDenial(session, rowKind)
             ' Approval needs the approve permission unless the kind posts on save. A
             ' posted-on-save kind cannot be saved without approving it.
-            If rowDenial = "" AndAlso rowApprove AndAlso Not rowKind.PostedOnSave AndAlso Not SilaAiDocumentRegistry.CanApprove(session, rowKind) Then rowDenial = "لا تملك صلاحية «اعتماد» في «" & rowKind.Name & "»."
+            If rowDenial = "" AndAlso rowApprove AndAlso Not rowKind.PostedOnSave AndAlso Not VelratoAiDocumentRegistry.CanApprove(session, rowKind) Then rowDenial = "لا تملك صلاحية «اعتماد» في «" & rowKind.Name & "»."
             If rowDenial = "" AndAlso Not rowApprove AndAlso rowKind.PostedOnSave Then rowDenial = "«" & rowKind.Name & "» يُعتمد عند الحفظ كما في الشاشة؛ اختر «حفظ واعتماد»."
             Dim writeResult As SilaAiWebDocumentRunner.Result
             If rowDenial <> "" Then

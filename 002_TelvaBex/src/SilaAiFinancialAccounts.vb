@@ -24,7 +24,7 @@ Friend NotInheritable Class SilaAiFinancialAccounts
     End Function
 
     Friend Shared Function Statement(ctx As SilaAgentToolContext, args As JObject) As SilaAgentToolResult
-        If ctx Is Nothing OrElse ctx.Session Is Nothing OrElse SilaAiEngine.TurnWebSession = Guid.Empty Then _
+        If ctx Is Nothing OrElse ctx.Session Is Nothing OrElse VelratoAiEngine.TurnWebSession = Guid.Empty Then _
             Return SilaAiFinancialReadPolicy.Unverified("جلسة كشف الحساب غير متاحة.")
         ' A filter this report cannot honour is refused rather than dropped. Dropping it would
         ' silently widen the statement's scope.
@@ -57,7 +57,7 @@ Friend NotInheritable Class SilaAiFinancialAccounts
         If costCenterId.HasValue Then catalogArguments("tree_cost_id") = CType(costCenterId.Value, JToken)
         If branchId.HasValue Then catalogArguments("branch_id") = CType(branchId.Value, JToken)
         If currencyId.HasValue Then catalogArguments("curr_id") = CType(currencyId.Value, JToken)
-        Return SilaAiCatalogReports.Execute(ctx, SilaAiEngine.TurnWebSession,
+        Return SilaAiCatalogReports.Execute(ctx, VelratoAiEngine.TurnWebSession,
                                             New JObject(New JProperty("report_key", "account_statement"),
                                                         New JProperty("params", catalogArguments),
                                                         New JProperty("format", "pdf")))
@@ -69,7 +69,7 @@ Friend NotInheritable Class SilaAiFinancialAccounts
     ''' </summary>
     Friend Shared Function ReadRoot(ctx As SilaAgentToolContext, root As Long) As SilaAccountBalanceReportResult
         If ctx Is Nothing OrElse ctx.Session Is Nothing OrElse root <= 0 _
-                OrElse SilaAiEngine.TurnWebSession = Guid.Empty Then Return Nothing
+                OrElse VelratoAiEngine.TurnWebSession = Guid.Empty Then Return Nothing
         Dim connectionString = ctx.ConnectionString
         Dim row = SilaPermissionDiagnostics.LoadLegacyRow(ctx.Session.UserNo, connectionString)
         Dim permission = SilaPermissionEvaluator.SnapshotForSource(
@@ -94,7 +94,7 @@ Friend NotInheritable Class SilaAiFinancialAccounts
             SilaPermissionEvaluator.EvaluateLegacyPermissionFor(subject, "ShowHideTree", False).ExecuteAllowed,
             "", "العملة الأساسية", False, Date.Today, Date.Today, 0, True)
         Dim result = SilaScopedAccountBalance.ReadWebAccountReport(
-            connectionString, SilaAiEngine.TurnWebSession, ctx.Session.UserNo, selection, "accounting.balances", root,
+            connectionString, VelratoAiEngine.TurnWebSession, ctx.Session.UserNo, selection, "accounting.balances", root,
             Nothing, Nothing)
         ' A result that is not ready, is incomplete, or is no longer current is discarded rather
         ' than returned partially.
@@ -142,7 +142,7 @@ Friend NotInheritable Class SilaAiFinancialAccounts
     End Function
 
     Friend Shared Function Run(ctx As SilaAgentToolContext, args As JObject) As SilaAgentToolResult
-        Dim webSessionId = SilaAiEngine.TurnWebSession
+        Dim webSessionId = VelratoAiEngine.TurnWebSession
         If webSessionId = Guid.Empty Then _
             Return SilaAiFinancialReadPolicy.Unverified("هذا المسار يحتاج جلسة حسابات موثقة.")
         ' Lowercased here, unlike the exact match in HandlesMetric.

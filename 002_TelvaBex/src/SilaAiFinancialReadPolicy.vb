@@ -16,8 +16,8 @@ Friend NotInheritable Class SilaAiFinancialReadPolicy
         Dim subject = SilaPermissionSubject.ForUser(session.UserNo, legacy, snapshot)
         Dim query = SilaInventoryReportQueryPolicy.DocumentReportFilter(header & ".DocumentType", header & ".SaveUser", kinds, receipt, subject)
         If BranchesEnabled(ctx.ConnectionString) Then
-            If Not SilaBranchService.SchemaReady(ctx.ConnectionString) Then Throw New InvalidOperationException("مخطط الفروع غير متاح؛ لم تُحسب أرقام التقرير.")
-            Dim branches = SilaAgentDimensionTools.AllowedBranches(ctx)
+            If Not VelratoBranchService.SchemaReady(ctx.ConnectionString) Then Throw New InvalidOperationException("مخطط الفروع غير متاح؛ لم تُحسب أرقام التقرير.")
+            Dim branches = VelratoAgentDimensionTools.AllowedBranches(ctx)
             If branches IsNot Nothing Then
                 ' Nothing means no branch limit. An empty list refuses instead of emitting an
                 ' empty IN list.
@@ -66,7 +66,7 @@ Friend NotInheritable Class SilaAiFinancialReadPolicy
         Dim subject = SilaPermissionSubject.ForUser(session.UserNo, legacy, snapshot)
         Dim query = SilaInventoryReportQueryPolicy.ResourceRowsPredicate("accounting.journalreport", line & ".DocumentType", header & ".SaveUser", subject)
         If BranchesEnabled(ctx.ConnectionString) Then
-            Dim branches = SilaAgentDimensionTools.AllowedBranches(ctx)
+            Dim branches = VelratoAgentDimensionTools.AllowedBranches(ctx)
             If branches IsNot Nothing Then
                 If branches.Count = 0 Then Throw New InvalidOperationException("لا توجد فروع مسموحة للحركة اليومية.")
                 Dim main = SilaBranchSession.MainBranchId(ctx.ConnectionString)
@@ -122,7 +122,7 @@ Friend NotInheritable Class SilaAiFinancialReadPolicy
     End Function
 
     Private Shared Function EffectiveDocumentCost(ctx As SilaAgentToolContext, subject As SilaPermissionSubject) As Long
-        Dim sessionId = SilaAiEngine.TurnWebSession
+        Dim sessionId = VelratoAiEngine.TurnWebSession
         ' Without a web session, the cost comes from the legacy row. User 0 gets none.
         If sessionId = Guid.Empty Then Return If(subject.UserNo = 0, 0L, SecurityNumber(subject.LegacyRow, "TreeCostID"))
         ' Pooling is off so this connection, with its read-only session key, ends with the Using

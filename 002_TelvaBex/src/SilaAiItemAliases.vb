@@ -20,7 +20,7 @@ Public NotInheritable Class SilaAiItemAliases
   ''' is.
   ''' </summary>
   Friend Shared Function KeyOf(paperText As String) As String
-    Dim canonical As String = SilaCanonicalTerms.NormalizeDigitsToWestern(SilaCanonicalTerms.NormalizeArabic(If(paperText, ""))).Trim().ToLowerInvariant()
+    Dim canonical As String = VelratoCanonicalTerms.NormalizeDigitsToWestern(VelratoCanonicalTerms.NormalizeArabic(If(paperText, ""))).Trim().ToLowerInvariant()
     canonical = System.Text.RegularExpressions.Regex.Replace(canonical, "\s+", " ")
     ' Text shorter than two characters after normalization gets an empty key, which Lookup and
     ' Learn treat as nothing to look up or store.
@@ -59,7 +59,7 @@ Public NotInheritable Class SilaAiItemAliases
   Public Shared Sub Learn(actorUserNo As Long, paperText As String, itemId As Long, itemName As String)
     If itemId <= 0 OrElse String.IsNullOrWhiteSpace(paperText) Then Return
     ' If the paper text is the item's own name, there is nothing to learn.
-    If String.Equals(SilaCanonicalTerms.NormalizeArabic(paperText).Trim(), SilaCanonicalTerms.NormalizeArabic(If(itemName, "")).Trim(), StringComparison.OrdinalIgnoreCase) Then Return
+    If String.Equals(VelratoCanonicalTerms.NormalizeArabic(paperText).Trim(), VelratoCanonicalTerms.NormalizeArabic(If(itemName, "")).Trim(), StringComparison.OrdinalIgnoreCase) Then Return
     Dim key As String = KeyOf(paperText)
     If key = "" Then Return
     Try

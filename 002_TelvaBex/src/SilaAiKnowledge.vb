@@ -146,16 +146,16 @@ Public NotInheritable Class SilaAiKnowledge
             If _chunks IsNot Nothing AndAlso stamp = _guideStamp Then Return _chunks
             Dim list As New List(Of Chunk)()
 
-            AddMarkdown(list, "system", "كيف يعمل نظام سيلا", SilaAiEngine.Knowledge("SILA_AI_SYSTEM.md"))
-            AddMarkdown(list, "system", "دورات العمل في سيلا", SilaAiEngine.Knowledge("SILA_AI_WORKFLOWS.md"))
-            AddMarkdown(list, "system", "مزايا سيلا AI", SilaAiEngine.Knowledge("SILA_AI_CAPABILITIES.md"))
-            AddAtlas(list, SilaAiEngine.Knowledge("SILA_AI_ATLAS.generated.md"))
+            AddMarkdown(list, "system", "كيف يعمل نظام سيلا", VelratoAiEngine.Knowledge("SILA_AI_SYSTEM.md"))
+            AddMarkdown(list, "system", "دورات العمل في سيلا", VelratoAiEngine.Knowledge("SILA_AI_WORKFLOWS.md"))
+            AddMarkdown(list, "system", "مزايا سيلا AI", VelratoAiEngine.Knowledge("SILA_AI_CAPABILITIES.md"))
+            AddAtlas(list, VelratoAiEngine.Knowledge("SILA_AI_ATLAS.generated.md"))
 
             ' Guide loading failures are swallowed, so the index still holds the system and atlas
             ' chunks added above.
             Try
-                Dim guideRoot = SilaGuideCatalog.DefaultRoot()
-                For Each topic In SilaGuideCatalog.Load(guideRoot)
+                Dim guideRoot = VelratoGuideCatalog.DefaultRoot()
+                For Each topic In VelratoGuideCatalog.Load(guideRoot)
                     If String.IsNullOrWhiteSpace(topic.RelativeFile) Then Continue For
                     Dim path = IO.Path.Combine(guideRoot, topic.RelativeFile.Replace("/"c, IO.Path.DirectorySeparatorChar))
                     If IO.File.Exists(path) Then
@@ -177,7 +177,7 @@ Public NotInheritable Class SilaAiKnowledge
 
     Private Shared Function GuideStamp() As Date
         Try
-            Dim idx = IO.Path.Combine(SilaGuideCatalog.DefaultRoot(), "index.json")
+            Dim idx = IO.Path.Combine(VelratoGuideCatalog.DefaultRoot(), "index.json")
             If IO.File.Exists(idx) Then Return IO.File.GetLastWriteTimeUtc(idx)
         Catch
         End Try

@@ -5,7 +5,7 @@ Imports Newtonsoft.Json.Linq
 Friend NotInheritable Class SilaAiManufacturing
     Private Shared ReadOnly Flags As System.Reflection.BindingFlags =
         Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic
-    Private Shared ReadOnly Demand As Type = GetType(SilaManufacturingDemandService)
+    Private Shared ReadOnly Demand As Type = GetType(VelratoManufacturingDemandService)
     ''' <summary>
     ''' Looked up once by name; when the method is missing this stays Nothing and Create returns a
     ''' message without touching the database.
@@ -102,7 +102,7 @@ Friend NotInheritable Class SilaAiManufacturing
                                     result As Outcome,
                                     webSession As Guid,
                                     effectId As Guid)
-        If Not SilaManufacturingDemandService.CanCreate() Then
+        If Not VelratoManufacturingDemandService.CanCreate() Then
             Throw New UnauthorizedAccessException("ليست لديك صلاحية إنشاء مذكرة تصنيع.")
         End If
         Using c As New Data.SqlClient.SqlConnection(connectionString)

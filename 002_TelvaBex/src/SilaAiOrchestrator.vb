@@ -14,9 +14,9 @@ Public NotInheritable Class SilaAiOrchestrator
 
     Friend Shared Function AuthorizeResourceUse(chatId As Long, use As SilaAiResourceUse, Optional acquire As Boolean = False) As Boolean
         If use IsNot Nothing AndAlso use.IsWeb Then
-            Return use.ChatId = chatId AndAlso SilaAiChannelPolicy.IsWebChat(chatId) AndAlso use.Work IsNot Nothing _
+            Return use.ChatId = chatId AndAlso VelratoAiChannelPolicy.IsWebChat(chatId) AndAlso use.Work IsNot Nothing _
                 AndAlso SilaActivationRuntime.IsLicenseWorkCurrent(use.Work) _
-                AndAlso SilaModuleAccessService.HasSilaAiLicence() AndAlso SilaWebSeats.RouteAllowsWeb()
+                AndAlso VelratoModuleAccessService.HasSilaAiLicence() AndAlso VelratoWebSeats.RouteAllowsWeb()
         End If
 
         Dim currentWork = SilaActivationRuntime.CaptureLicenseWork()
@@ -117,8 +117,8 @@ Public NotInheritable Class SilaAiOrchestrator
                 Return Task.FromResult(FinalizeResult(logContext, batchPrintResult))
             End If
 
-            If parts.Length = 4 AndAlso SilaReceiptBatchPrintWizardService.IsCallbackAction(actionName) Then
-                Dim receiptBatchPrintResult = SilaReceiptBatchPrintWizardService.ProcessCallback(chatId, callbackData, logContext)
+            If parts.Length = 4 AndAlso VelratoReceiptBatchPrintWizardService.IsCallbackAction(actionName) Then
+                Dim receiptBatchPrintResult = VelratoReceiptBatchPrintWizardService.ProcessCallback(chatId, callbackData, logContext)
                 If receiptBatchPrintResult IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(receiptBatchPrintResult.MessageText) Then
                     SilaAiSessionStore.RememberAssistantMessage(chatId, SilaResultFormatter.ToPlainText(receiptBatchPrintResult.MessageText), 10)
                 End If
@@ -171,8 +171,8 @@ Public NotInheritable Class SilaAiOrchestrator
                 Return Task.FromResult(FinalizeResult(logContext, scenarioCallbackResult))
             End If
 
-            If parts.Length = 4 AndAlso (actionName.StartsWith("journal_", StringComparison.OrdinalIgnoreCase) OrElse SilaJournalEntryService.IsShortJournalCallbackAction(actionName)) Then
-                Dim journalCallbackResult = SilaJournalEntryService.ProcessJournalCallback(chatId, callbackData, logContext)
+            If parts.Length = 4 AndAlso (actionName.StartsWith("journal_", StringComparison.OrdinalIgnoreCase) OrElse VelratoJournalEntryService.IsShortJournalCallbackAction(actionName)) Then
+                Dim journalCallbackResult = VelratoJournalEntryService.ProcessJournalCallback(chatId, callbackData, logContext)
                 If journalCallbackResult IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(journalCallbackResult.MessageText) Then
                     SilaAiSessionStore.RememberAssistantMessage(chatId, SilaResultFormatter.ToPlainText(journalCallbackResult.MessageText), 10)
                 End If
@@ -220,7 +220,7 @@ Public NotInheritable Class SilaAiOrchestrator
 
             logContext.UserText = pendingPlanSession.UserText
             Dim invoiceDraftCallbackCompatible As Boolean = SilaInvoiceEntryService.IsInvoiceDraftCallbackCompatible(pendingPlanSession.PendingEntityType, selectedType, actionName)
-            Dim inventoryAnalysisCallbackCompatible As Boolean = SilaInventoryMovementAnalyzer.IsInventoryAnalysisPendingType(pendingPlanSession.PendingEntityType) AndAlso String.Equals(selectedType, "item", StringComparison.OrdinalIgnoreCase)
+            Dim inventoryAnalysisCallbackCompatible As Boolean = VelratoInventoryMovementAnalyzer.IsInventoryAnalysisPendingType(pendingPlanSession.PendingEntityType) AndAlso String.Equals(selectedType, "item", StringComparison.OrdinalIgnoreCase)
             Dim salesReconciliationCallbackCompatible As Boolean = SilaSalesReconciliationAnalyzer.IsPendingType(pendingPlanSession.PendingEntityType) AndAlso String.Equals(selectedType, "account", StringComparison.OrdinalIgnoreCase)
             Dim receiptDraftCallbackCompatible As Boolean = False
             Dim costCallbackCompatible As Boolean = SilaCostAccountingAnalyticsService.IsCostAccountingPendingType(pendingPlanSession.PendingEntityType) AndAlso SilaCostAccountingAnalyticsService.IsCostAccountingPendingType(selectedType)
@@ -288,7 +288,7 @@ Public NotInheritable Class SilaAiOrchestrator
                 Return Task.FromResult(FinalizeResult(logContext, costCallbackResult))
             End If
 
-            If SilaInventoryMovementAnalyzer.IsInventoryAnalysisPendingType(pendingPlanSession.PendingEntityType) Then
+            If VelratoInventoryMovementAnalyzer.IsInventoryAnalysisPendingType(pendingPlanSession.PendingEntityType) Then
                 If Not String.Equals(selectedType, "item", StringComparison.OrdinalIgnoreCase) Then
                     Return Task.FromResult(FinalizeResult(logContext, SilaProcessResult.CreateFailure("الخيار المحدد لتحليل الصنف لم يعد صالحاً.", ""), "validation_fail"))
                 End If
@@ -307,7 +307,7 @@ Public NotInheritable Class SilaAiOrchestrator
                     Return Task.FromResult(FinalizeResult(logContext, SilaProcessResult.CreateFailure("الخيار المحدد لتحليل الصنف لم يعد صالحاً.", ""), "validation_fail"))
                 End If
 
-                Dim analysisCallbackResult = SilaInventoryMovementAnalyzer.ProcessPendingItemPick(chatId, pendingPlanSession, entityId, logContext)
+                Dim analysisCallbackResult = VelratoInventoryMovementAnalyzer.ProcessPendingItemPick(chatId, pendingPlanSession, entityId, logContext)
                 If analysisCallbackResult IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(analysisCallbackResult.MessageText) Then
                     SilaAiSessionStore.RememberAssistantMessage(chatId, SilaResultFormatter.ToPlainText(analysisCallbackResult.MessageText), 10)
                 End If
@@ -411,7 +411,7 @@ Public NotInheritable Class SilaAiOrchestrator
                 Return Task.FromResult(FinalizeResult(logContext, cashDraftResult))
             End If
 
-            If SilaJournalEntryService.IsJournalDraftPendingType(pendingPlanSession.PendingEntityType) Then
+            If VelratoJournalEntryService.IsJournalDraftPendingType(pendingPlanSession.PendingEntityType) Then
                 Dim validJournalDraftCallback As Boolean = False
                 If pendingPlanSession.Options IsNot Nothing Then
                     For Each candidate As VelratoSuggestionOption In pendingPlanSession.Options
@@ -426,7 +426,7 @@ Public NotInheritable Class SilaAiOrchestrator
                     Return Task.FromResult(FinalizeResult(logContext, SilaProcessResult.CreateFailure("الخيار المحدد لمسودة القيد لم يعد صالحاً.", ""), "validation_fail"))
                 End If
 
-                Dim journalDraftResult = SilaJournalEntryService.ProcessDraftPick(chatId, pendingPlanSession, selectedType, entityId, logContext)
+                Dim journalDraftResult = VelratoJournalEntryService.ProcessDraftPick(chatId, pendingPlanSession, selectedType, entityId, logContext)
                 If journalDraftResult IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(journalDraftResult.MessageText) Then
                     SilaAiSessionStore.RememberAssistantMessage(chatId, SilaResultFormatter.ToPlainText(journalDraftResult.MessageText), 10)
                 End If
@@ -561,7 +561,7 @@ Public NotInheritable Class SilaAiOrchestrator
         Dim normalized As String = If(text, "").Trim().ToLowerInvariant()
         If normalized = "" Then Return False
 
-        normalized = SilaCanonicalTerms.NormalizeArabic(normalized).ToLowerInvariant()
+        normalized = VelratoCanonicalTerms.NormalizeArabic(normalized).ToLowerInvariant()
         normalized = Regex.Replace(normalized, "\s+", " ").Trim()
 
         Select Case normalized
@@ -597,7 +597,7 @@ Public NotInheritable Class SilaAiOrchestrator
             Return True
         End If
 
-        If SilaJournalEntryService.IsShortJournalCallbackAction(normalizedAction) Then
+        If VelratoJournalEntryService.IsShortJournalCallbackAction(normalizedAction) Then
             Return True
         End If
 
@@ -663,19 +663,19 @@ Public NotInheritable Class SilaAiOrchestrator
     End Function
 
     Private Shared Function LooksLikeDirectReceiptReportRequest(text As String) As Boolean
-        Dim normalized As String = SilaCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
+        Dim normalized As String = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
         If normalized = "" Then Return False
 
         If SilaBusinessRules.IsReceiptDetailSingleRequestText(normalized) OrElse SilaBusinessRules.IsReceiptDetailBatchRequestText(normalized) Then
             Return False
         End If
 
-        Dim hasAccount As Boolean = SilaCanonicalTerms.ContainsAny(normalized,
+        Dim hasAccount As Boolean = VelratoCanonicalTerms.ContainsAny(normalized,
             U("0627 0646 0634 0626"), U("0623 0646 0634 0626"), U("0625 0646 0634 0627 0621"), U("0627 0646 0634 0627 0621"),
             U("0627 0646 0634 0627"), U("0623 0646 0634 0623"), U("0639 0645 0644 0627 0621"),
             U("0627 0639 0645 0644"), U("0645 0646 0634 0623"), U("0645 0646 0634 0627 0621"))
-        Dim hasAggregate As Boolean = SilaCanonicalTerms.ContainsAny(normalized, U("0645 062C 0645 0639"), U("0625 062C 0645 0627 0644 064A"), U("0627 062C 0645 0627 0644 064A"), U("0643 0634 0641"))
-        Dim hasJournalFlexibility As Boolean = SilaCanonicalTerms.ContainsAny(normalized, U("062A 0631 062D 064A 0644"), U("062A 0631 062D 064A 0644 0627 062A"), U("0642 064A 062F"), U("0642 064A 0648 062F"), U("0642 064A 062F 0020 0645 0627 0644 064A"))
+        Dim hasAggregate As Boolean = VelratoCanonicalTerms.ContainsAny(normalized, U("0645 062C 0645 0639"), U("0625 062C 0645 0627 0644 064A"), U("0627 062C 0645 0627 0644 064A"), U("0643 0634 0641"))
+        Dim hasJournalFlexibility As Boolean = VelratoCanonicalTerms.ContainsAny(normalized, U("062A 0631 062D 064A 0644"), U("062A 0631 062D 064A 0644 0627 062A"), U("0642 064A 062F"), U("0642 064A 0648 062F"), U("0642 064A 062F 0020 0645 0627 0644 064A"))
         If hasAccount AndAlso Not hasAggregate Then Return False
 
         If SilaBusinessRules.IsReceiptMovementReportRequestText(normalized) Then Return True
@@ -683,7 +683,7 @@ Public NotInheritable Class SilaAiOrchestrator
     End Function
 
     Private Shared Function ExtractDirectReceiptReportAccountCandidate(text As String) As String
-        Dim normalized As String = SilaCanonicalTerms.NormalizeArabic(If(text, ""))
+        Dim normalized As String = VelratoCanonicalTerms.NormalizeArabic(If(text, ""))
         If normalized = "" Then Return ""
 
         normalized = Regex.Replace(normalized, "(?:من\s+)?\d{4}[-/]\d{1,2}[-/]\d{1,2}\s*(?:الى|الي|لغاية|حتى|حتي)\s*\d{4}[-/]\d{1,2}[-/]\d{1,2}", " ", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
@@ -705,7 +705,7 @@ Public NotInheritable Class SilaAiOrchestrator
             U("0645 0646"), U("0627 0644 0649")
         }
         For Each tokenText In removableTokens
-            Dim token As String = SilaCanonicalTerms.NormalizeArabic(tokenText)
+            Dim token As String = VelratoCanonicalTerms.NormalizeArabic(tokenText)
             If Not String.IsNullOrWhiteSpace(token) Then
                 normalized = Regex.Replace(normalized, "(^|\s)" & Regex.Escape(token) & "(\s|$)", " ", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
             End If
@@ -742,7 +742,7 @@ Public NotInheritable Class SilaAiOrchestrator
             End If
         End If
 
-        If Not intentBuild.ShouldUseRoute AndAlso Not SilaRouteRegistry.IsKnownRoute(intentKey) Then
+        If Not intentBuild.ShouldUseRoute AndAlso Not VelratoRouteRegistry.IsKnownRoute(intentKey) Then
             Return False
         End If
 
@@ -753,7 +753,7 @@ Public NotInheritable Class SilaAiOrchestrator
                 Return True
             Case "inactive_accounts_report"
                 Dim inactiveResult As SilaProcessResult = Nothing
-                If SilaInactiveAccountsReportService.TryProcessMessage(chatId, cleanText, logContext, inactiveResult) Then
+                If VelratoInactiveAccountsReportService.TryProcessMessage(chatId, cleanText, logContext, inactiveResult) Then
                     result = inactiveResult
                     Return True
                 End If
@@ -797,7 +797,7 @@ Public NotInheritable Class SilaAiOrchestrator
                 End If
 
                 Dim journalResult As SilaProcessResult = Nothing
-                If SilaJournalEntryService.TryProcessMessage(chatId, cleanText, logContext, journalResult) Then
+                If VelratoJournalEntryService.TryProcessMessage(chatId, cleanText, logContext, journalResult) Then
                     result = journalResult
                     Return True
                 End If
@@ -815,7 +815,7 @@ Public NotInheritable Class SilaAiOrchestrator
                 End If
         End Select
 
-        If intentBuild.ShouldUseRoute AndAlso SilaRouteRegistry.IsKnownRoute(intentKey) Then
+        If intentBuild.ShouldUseRoute AndAlso VelratoRouteRegistry.IsKnownRoute(intentKey) Then
             result = SilaProcessResult.CreateFailure("فهمت نوع الطلب، لكن لم أستطع إكماله من هذا المسار. اكتب التفاصيل الناقصة بوضوح أو أعد صياغة الطلب.", "")
             Return True
         End If
@@ -882,7 +882,7 @@ Public NotInheritable Class SilaAiOrchestrator
         Try
             SilaAiSessionStore.CleanupExpired(logContext)
             If Not SilaTelegramAuthService.HasAuthenticatedSession(chatId, logContext) Then
-                Return Task.FromResult(SilaTelegramResponseBuilder.Build(FinalizeResult(logContext, SilaProcessResult.CreateFailure("يجب تسجيل الدخول أولاً لاستخدام البوت.", ""), "validation_fail")))
+                Return Task.FromResult(VelratoTelegramResponseBuilder.Build(FinalizeResult(logContext, SilaProcessResult.CreateFailure("يجب تسجيل الدخول أولاً لاستخدام البوت.", ""), "validation_fail")))
             End If
 
             If payload IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(inputText) Then
@@ -898,9 +898,9 @@ Public NotInheritable Class SilaAiOrchestrator
                 SilaAiSessionStore.RememberAssistantMessage(chatId, SilaResultFormatter.ToPlainText(result.MessageText), 10)
             End If
 
-            Return Task.FromResult(SilaTelegramResponseBuilder.Build(FinalizeResult(logContext, result)))
+            Return Task.FromResult(VelratoTelegramResponseBuilder.Build(FinalizeResult(logContext, result)))
         Catch ex As Exception
-            Return Task.FromResult(SilaTelegramResponseBuilder.Build(FinalizeResult(logContext, SilaProcessResult.CreateFailure("حدث خطأ أثناء قراءة أصناف الفاتورة من الرسالة.", ex.Message), "validation_fail")))
+            Return Task.FromResult(VelratoTelegramResponseBuilder.Build(FinalizeResult(logContext, SilaProcessResult.CreateFailure("حدث خطأ أثناء قراءة أصناف الفاتورة من الرسالة.", ex.Message), "validation_fail")))
         End Try
     End Function
 
@@ -921,7 +921,7 @@ Public NotInheritable Class SilaAiOrchestrator
         Try
             SilaAiSessionStore.CleanupExpired(logContext)
             If Not SilaTelegramAuthService.HasAuthenticatedSession(chatId, logContext) Then
-                Return Task.FromResult(SilaTelegramResponseBuilder.Build(FinalizeResult(logContext, SilaProcessResult.CreateFailure("يجب تسجيل الدخول أولاً لاستخدام البوت.", ""), "validation_fail")))
+                Return Task.FromResult(VelratoTelegramResponseBuilder.Build(FinalizeResult(logContext, SilaProcessResult.CreateFailure("يجب تسجيل الدخول أولاً لاستخدام البوت.", ""), "validation_fail")))
             End If
 
             If payload IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(inputText) Then
@@ -937,9 +937,9 @@ Public NotInheritable Class SilaAiOrchestrator
                 SilaAiSessionStore.RememberAssistantMessage(chatId, SilaResultFormatter.ToPlainText(result.MessageText), 10)
             End If
 
-            Return Task.FromResult(SilaTelegramResponseBuilder.Build(FinalizeResult(logContext, result)))
+            Return Task.FromResult(VelratoTelegramResponseBuilder.Build(FinalizeResult(logContext, result)))
         Catch ex As Exception
-            Return Task.FromResult(SilaTelegramResponseBuilder.Build(FinalizeResult(logContext, SilaProcessResult.CreateFailure("حدث خطأ أثناء قراءة أصناف الجرد من الرسالة.", ex.Message), "validation_fail")))
+            Return Task.FromResult(VelratoTelegramResponseBuilder.Build(FinalizeResult(logContext, SilaProcessResult.CreateFailure("حدث خطأ أثناء قراءة أصناف الجرد من الرسالة.", ex.Message), "validation_fail")))
         End Try
     End Function
 
@@ -1020,7 +1020,7 @@ Public NotInheritable Class SilaAiOrchestrator
         }
         SilaAiSessionStore.SavePendingPlan(pending)
 
-        Dim replyMarkup = SilaTelegramInlinePicker.BuildPicker(pending.SessionId, "account", childSuggestions, logContext)
+        Dim replyMarkup = VelratoTelegramInlinePicker.BuildPicker(pending.SessionId, "account", childSuggestions, logContext)
         Dim messageText As String = "الحساب «" & accountLabel & "» حساب رئيسي." & Environment.NewLine &
                                     "كشف الحساب العادي يحتاج حساباً تحليلياً." & Environment.NewLine &
                                     "اختر حساباً تحليلياً تحته، أو اكتب حساباً آخر."
@@ -1097,22 +1097,22 @@ Public NotInheritable Class SilaAiOrchestrator
     End Function
 
     Private Shared Function ClassifyHighPriorityFinancialIntent(text As String, chatId As Long, logContext As SilaAiLogContext) As String
-        Dim normalized As String = SilaCanonicalTerms.NormalizeArabic((If(text, "")).Trim()).ToLowerInvariant()
+        Dim normalized As String = VelratoCanonicalTerms.NormalizeArabic((If(text, "")).Trim()).ToLowerInvariant()
         Dim isTrialBalance As Boolean = SilaTrialBalanceReportService.LooksLikeTrialBalanceRequest(normalized)
         Dim isFinalReport As Boolean = SilaFinalReportService.LooksLikeFinalReportRequest(normalized)
         Dim isAccountingInsight As Boolean = SilaAccountingInsightService.LooksLikeAccountingInsightRequest(normalized)
         Dim isInvoiceReapproval As Boolean = SilaInvoiceReapprovalService.LooksLikeInvoiceReapprovalRequest(normalized)
         Dim hasJournalKeyword As Boolean = ContainsJournalRouteKeyword(normalized)
-        Dim hasCashKeyword As Boolean = SilaCanonicalTerms.ContainsAny(normalized, "خزينة", "خزينه", "الخزينة", "الخزينه", "الخزائن", "الخزاين", "الصندوق")
-        Dim hasCashAdjustmentReason As Boolean = SilaCanonicalTerms.ContainsAny(normalized, "عجز", "فائض", "فايض", "تسوية", "تسويه", "جرد", "فروقات نقدية", "فروقات نقديه", "فروقات الصندوق")
+        Dim hasCashKeyword As Boolean = VelratoCanonicalTerms.ContainsAny(normalized, "خزينة", "خزينه", "الخزينة", "الخزينه", "الخزائن", "الخزاين", "الصندوق")
+        Dim hasCashAdjustmentReason As Boolean = VelratoCanonicalTerms.ContainsAny(normalized, "عجز", "فائض", "فايض", "تسوية", "تسويه", "جرد", "فروقات نقدية", "فروقات نقديه", "فروقات الصندوق")
         Dim hasCashReconciliation As Boolean = hasCashKeyword AndAlso hasCashAdjustmentReason
         Dim hasInventoryCountKeyword As Boolean = normalized.Contains("جرد")
-        Dim hasInventoryGoodsKeyword As Boolean = SilaCanonicalTerms.ContainsAny(normalized, "صنف", "اصناف", "أصناف", "المخزون", "مخزون", "مخزن", "المخزن", "كمية", "الكميه", "الكمية")
-        Dim hasInvoiceCreateCommand As Boolean = SilaCanonicalTerms.ContainsAny(normalized, "فاتورة", "فواتير") AndAlso SilaCanonicalTerms.ContainsAny(normalized, "انشئ", "انشاء", "انشا", "أنشئ", "إنشاء", "أنشأ", "سجل", "اعمل", "ادخال", "إدخال")
-        Dim hasInvoiceReportCommand As Boolean = SilaCanonicalTerms.ContainsAny(normalized, "حركة", "تقرير", "كشف", "اطبع", "طباعة", "طباعه")
-        Dim hasReceiptKeyword As Boolean = SilaCanonicalTerms.ContainsAny(normalized, "ايصال", "إيصال", "اصال", "إصال", "سند قبض", "سند دفع")
-        Dim hasReceiptTreasuryMove As Boolean = SilaCanonicalTerms.ContainsAny(normalized, "قبض", "دفع", "صرف")
-        Dim hasReceiptCreateCommand As Boolean = SilaCanonicalTerms.ContainsAny(normalized, "انشئ", "أنشئ", "إنشاء", "انشاء", "انشا", "أنشأ", "انشي", "اعمل", "سجل", "ادخل", "إدخال")
+        Dim hasInventoryGoodsKeyword As Boolean = VelratoCanonicalTerms.ContainsAny(normalized, "صنف", "اصناف", "أصناف", "المخزون", "مخزون", "مخزن", "المخزن", "كمية", "الكميه", "الكمية")
+        Dim hasInvoiceCreateCommand As Boolean = VelratoCanonicalTerms.ContainsAny(normalized, "فاتورة", "فواتير") AndAlso VelratoCanonicalTerms.ContainsAny(normalized, "انشئ", "انشاء", "انشا", "أنشئ", "إنشاء", "أنشأ", "سجل", "اعمل", "ادخال", "إدخال")
+        Dim hasInvoiceReportCommand As Boolean = VelratoCanonicalTerms.ContainsAny(normalized, "حركة", "تقرير", "كشف", "اطبع", "طباعة", "طباعه")
+        Dim hasReceiptKeyword As Boolean = VelratoCanonicalTerms.ContainsAny(normalized, "ايصال", "إيصال", "اصال", "إصال", "سند قبض", "سند دفع")
+        Dim hasReceiptTreasuryMove As Boolean = VelratoCanonicalTerms.ContainsAny(normalized, "قبض", "دفع", "صرف")
+        Dim hasReceiptCreateCommand As Boolean = VelratoCanonicalTerms.ContainsAny(normalized, "انشئ", "أنشئ", "إنشاء", "انشاء", "انشا", "أنشأ", "انشي", "اعمل", "سجل", "ادخل", "إدخال")
         Dim hasExplicitReceiptSignal As Boolean = ((hasReceiptKeyword AndAlso hasReceiptTreasuryMove) OrElse (hasReceiptCreateCommand AndAlso hasReceiptTreasuryMove)) AndAlso Not hasJournalKeyword AndAlso Not hasInvoiceReportCommand
         Dim hasFlexibleJournalSignal As Boolean = Not hasJournalKeyword AndAlso Not hasInvoiceReportCommand AndAlso Not hasInvoiceCreateCommand AndAlso Not hasExplicitReceiptSignal AndAlso LooksLikeFlexibleJournalPosting(normalized)
         Dim hasInventoryCountSignal As Boolean = hasInventoryCountKeyword AndAlso hasInventoryGoodsKeyword AndAlso Not hasJournalKeyword AndAlso Not hasInvoiceCreateCommand AndAlso Not hasExplicitReceiptSignal AndAlso Not hasInvoiceReportCommand AndAlso (Not hasCashKeyword OrElse hasInventoryGoodsKeyword)
@@ -1134,14 +1134,14 @@ Public NotInheritable Class SilaAiOrchestrator
         Dim normalized As String = If(normalizedText, "")
         If normalized = "" Then Return False
 
-        If SilaCanonicalTerms.ContainsAny(normalized, "تقرير", "كشف", "حركة", "اطبع", "طباعة", "فاتورة", "فواتير", "ايصال", "إيصال") Then
+        If VelratoCanonicalTerms.ContainsAny(normalized, "تقرير", "كشف", "حركة", "اطبع", "طباعة", "فاتورة", "فواتير", "ايصال", "إيصال") Then
             Return False
         End If
 
-        Dim hasPostVerb As Boolean = SilaCanonicalTerms.ContainsAny(normalized,
+        Dim hasPostVerb As Boolean = VelratoCanonicalTerms.ContainsAny(normalized,
             "اثبت", "إثبت", "ثبت", "سجل", "سجلها", "سجل العملية", "سجل العمليه", "قيدها", "قيّدها", "رحلها", "رحّلها",
             "حولها", "حوّلها", "اعمل معالجة", "معالجة محاسبية", "معالجه محاسبيه")
-        Dim hasAccountingSubject As Boolean = SilaCanonicalTerms.ContainsAny(normalized,
+        Dim hasAccountingSubject As Boolean = VelratoCanonicalTerms.ContainsAny(normalized,
             "اصل", "أصل", "اهلاك", "إهلاك", "مصروف", "مصاريف", "ايراد", "إيراد", "مورد", "عميل", "خزينة", "الخزينة",
             "مصرف", "بنك", "سداد", "تحصيل", "عهدة", "مرتبات", "رواتب", "تسوية", "تسويه", "شراء", "اشترينا", "اشتريت")
         Dim hasAmount As Boolean = Regex.IsMatch(normalized, "\d")
@@ -1151,15 +1151,15 @@ Public NotInheritable Class SilaAiOrchestrator
 
     Private Shared Function ContainsJournalRouteKeyword(normalizedText As String) As Boolean
         Dim normalized As String = If(normalizedText, "")
-        Return SilaCanonicalTerms.ContainsAny(normalized,
+        Return VelratoCanonicalTerms.ContainsAny(normalized,
             "قيد", "قيود", "قيد مالي", "قيد محاسبي",
             "ترحيل قيد", "رحل قيد", "رحّل قيد",
             "انشئ قيد", "إنشاء قيد", "أنشئ قيد", "اعمل قيد", "سجل قيد",
             "اقترح قيد", "القيد المناسب",
             "شراء اصل", "شراء أصل", "اشتريت اصل", "اشتريت أصل", "اشترينا اصل", "اشترينا أصل",
             "اصل جديد", "أصل جديد") OrElse
-            (SilaCanonicalTerms.ContainsAny(normalized, "اثبت", "إثبت", "ثبت", "سجل العملية", "سجل العمليه") AndAlso
-             SilaCanonicalTerms.ContainsAny(normalized, "اصل", "أصل", "اهلاك", "إهلاك", "مصروف", "سداد", "تحصيل", "تسوية", "تسويه"))
+            (VelratoCanonicalTerms.ContainsAny(normalized, "اثبت", "إثبت", "ثبت", "سجل العملية", "سجل العمليه") AndAlso
+             VelratoCanonicalTerms.ContainsAny(normalized, "اصل", "أصل", "اهلاك", "إهلاك", "مصروف", "سداد", "تحصيل", "تسوية", "تسويه"))
     End Function
 
     Private Shared Sub BypassPendingReceiptForJournalKeyword(chatId As Long, selectedIntent As String, logContext As SilaAiLogContext)
@@ -1221,7 +1221,7 @@ Public NotInheritable Class SilaAiOrchestrator
     End Function
 
     Private Shared Function IsDisabledLegacyCommand(text As String) As Boolean
-        Dim normalized As String = SilaCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
+        Dim normalized As String = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
         Return normalized = "pdf" OrElse normalized = "/pdf" OrElse normalized = "refresh" OrElse normalized = "تقرير"
     End Function
 
@@ -1540,10 +1540,10 @@ Public NotInheritable Class SilaAiOrchestrator
     End Sub
 
     Private Shared Function LooksLikeFreshUserQuery(text As String) As Boolean
-        Dim normalized As String = SilaCanonicalTerms.NormalizeArabic(If(text, "")).Trim().ToLowerInvariant()
+        Dim normalized As String = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).Trim().ToLowerInvariant()
         If normalized = "" Then Return False
 
-        Return SilaCanonicalTerms.ContainsAny(normalized, "رصيد", "حركة حساب", "كشف حساب", "بيان حساب",
+        Return VelratoCanonicalTerms.ContainsAny(normalized, "رصيد", "حركة حساب", "كشف حساب", "بيان حساب",
                                "حركة صنف", "حركه صنف", "حركة الصنف", "حركه الصنف", "تقرير", "قائمة",
                                "تحليل", "حلل", "راجع", "كم", "عدد", "فاتورة", "فواتير",
                                "ايصال", "إيصال", "قيد", "قيود", "جرد",
@@ -1584,10 +1584,10 @@ Public NotInheritable Class SilaAiOrchestrator
     End Function
 
     Private Shared Function LooksLikeExplicitParentAggregateRequest(userText As String) As Boolean
-        Dim normalized As String = SilaCanonicalTerms.NormalizeArabic(If(userText, "")).Trim().ToLowerInvariant()
+        Dim normalized As String = VelratoCanonicalTerms.NormalizeArabic(If(userText, "")).Trim().ToLowerInvariant()
         If normalized = "" Then Return False
 
-        Return SilaCanonicalTerms.ContainsAny(normalized, "مجمع", "تجميعي", "اجمالي", "إجمالي", "حساب رئيسي", "الحساب الرئيسي", "كل الحسابات التابعة", "الحسابات التابعة", "حركة الحساب الرئيسي")
+        Return VelratoCanonicalTerms.ContainsAny(normalized, "مجمع", "تجميعي", "اجمالي", "إجمالي", "حساب رئيسي", "الحساب الرئيسي", "كل الحسابات التابعة", "الحسابات التابعة", "حركة الحساب الرئيسي")
     End Function
 
     Private Shared Function PendingPlanJsonLooksLikeAccounts(pendingPlanJson As String) As Boolean
@@ -1917,7 +1917,7 @@ Public NotInheritable Class SilaAiOrchestrator
 
     Public Shared Async Function ProcessCallbackResponse(chatId As Long, callbackData As String, Optional resourceUse As SilaAiResourceUse = Nothing) As Task(Of TelegramResponse)
         Dim result = Await ProcessCallbackSelection(chatId, callbackData, resourceUse).ConfigureAwait(False)
-        Return SilaTelegramResponseBuilder.Build(result)
+        Return VelratoTelegramResponseBuilder.Build(result)
     End Function
 
     Public Shared Async Function ProcessMessage(chatId As Long, userText As String, Optional resourceUse As SilaAiResourceUse = Nothing) As Task(Of SilaProcessResult)
@@ -1946,7 +1946,7 @@ Public NotInheritable Class SilaAiOrchestrator
                 Return FinalizeResult(logContext, SilaProcessResult.CreateSuccess("تم إلغاء العملية الحالية. يمكنك إرسال طلب جديد الآن.", "", 0, "global_cancelled", "", "", "", "application/pdf"), "success")
             End If
 
-            If IsDisabledLegacyCommand(inputText) AndAlso Not (SilaAssistantGateway.IsWebTurn AndAlso SilaAgentRuntime.ShouldHandle()) Then
+            If IsDisabledLegacyCommand(inputText) AndAlso Not (SilaAssistantGateway.IsWebTurn AndAlso VelratoAgentRuntime.ShouldHandle()) Then
                 Return FinalizeResult(logContext, SilaProcessResult.CreateFailure("أوامر PDF القديمة معطلة. أرسل سؤالك مباشرة وسيتم إرسال النتائج الجدولية كملف PDF تلقائيًا عند الحاجة.", ""), "validation_fail")
             End If
 
@@ -1971,7 +1971,7 @@ Public NotInheritable Class SilaAiOrchestrator
             End If
 
             Dim agentCommandResult As SilaProcessResult = Nothing
-            If SilaAgentRuntime.TryHandleCommand(chatId, inputText, logContext, agentCommandResult) Then
+            If VelratoAgentRuntime.TryHandleCommand(chatId, inputText, logContext, agentCommandResult) Then
                 Return CompleteServiceResult(chatId, agentCommandResult, logContext)
             End If
 
@@ -2054,7 +2054,7 @@ Public NotInheritable Class SilaAiOrchestrator
             End If
 
             Dim receiptBatchPrintResult As SilaProcessResult = Nothing
-            If SilaReceiptBatchPrintWizardService.TryProcessMessage(chatId, inputText, logContext, receiptBatchPrintResult) Then
+            If VelratoReceiptBatchPrintWizardService.TryProcessMessage(chatId, inputText, logContext, receiptBatchPrintResult) Then
                 SilaAiRuntimeLogger.WriteRuntimeEvent("ROUTING_SELECTED", "تم اختيار مسار المعالجة.", New Dictionary(Of String, Object) From {
                     {"chat_id", chatId},
                     {"route", "receipt_batch_print"}
@@ -2063,7 +2063,7 @@ Public NotInheritable Class SilaAiOrchestrator
             End If
 
             Dim inventoryAccountReconciliationResult As SilaProcessResult = Nothing
-            If SilaInventoryAccountValueReconciliationAnalyzer.TryProcessMessage(chatId, inputText, logContext, inventoryAccountReconciliationResult) Then
+            If VelratoInventoryAccountValueReconciliationAnalyzer.TryProcessMessage(chatId, inputText, logContext, inventoryAccountReconciliationResult) Then
                 Return CompleteServiceResult(chatId, inventoryAccountReconciliationResult, logContext)
             End If
 
@@ -2151,7 +2151,7 @@ Public NotInheritable Class SilaAiOrchestrator
                             Return CompleteServiceResult(chatId, advisorResult, logContext)
                         End If
                         Dim journalResult As SilaProcessResult = Nothing
-                        If SilaJournalEntryService.TryProcessMessage(chatId, inputText, logContext, journalResult) Then
+                        If VelratoJournalEntryService.TryProcessMessage(chatId, inputText, logContext, journalResult) Then
                             Return CompleteServiceResult(chatId, journalResult, logContext)
                         End If
                         Return FinalizeResult(logContext, SilaProcessResult.CreateFailure("فهمت أن الطلب قيد مالي، لكن لم أستطع بناء مسودة القيد. اكتب المدين والدائن والقيمة بوضوح.", ""), "validation_fail")
@@ -2171,7 +2171,7 @@ Public NotInheritable Class SilaAiOrchestrator
             End If
 
             Dim directInactiveAccountsResult As SilaProcessResult = Nothing
-            If SilaInactiveAccountsReportService.TryProcessMessage(chatId, inputText, logContext, directInactiveAccountsResult) Then
+            If VelratoInactiveAccountsReportService.TryProcessMessage(chatId, inputText, logContext, directInactiveAccountsResult) Then
                 Return CompleteServiceResult(chatId, directInactiveAccountsResult, logContext)
             End If
 
@@ -2226,7 +2226,7 @@ Public NotInheritable Class SilaAiOrchestrator
             End If
 
             Dim directJournalResult As SilaProcessResult = Nothing
-            If SilaJournalEntryService.TryProcessMessage(chatId, inputText, logContext, directJournalResult) Then
+            If VelratoJournalEntryService.TryProcessMessage(chatId, inputText, logContext, directJournalResult) Then
                 Return CompleteServiceResult(chatId, directJournalResult, logContext)
             End If
 
@@ -2253,7 +2253,7 @@ Public NotInheritable Class SilaAiOrchestrator
 
             SilaAiRuntimeLogger.MarkStage(logContext, "parse")
             Return FinalizeResult(logContext, SilaProcessResult.CreateFailure("تعذر فهم الطلب بصيغة صالحة.", ""), "parse_fail")
-        Catch ex As SilaAiQuotaException
+        Catch ex As VelratoAiQuotaException
             SilaAiRuntimeLogger.WriteFailure(logContext, logContext.CurrentStage, ex)
             Return FinalizeResult(logContext, SilaProcessResult.CreateFailure(If(ex.UserMessage, SilaAiQuotaService.BuildQuotaExceededMessage()), ex.ReasonCode), "validation_fail")
         Catch ex As Exception
@@ -2264,7 +2264,7 @@ Public NotInheritable Class SilaAiOrchestrator
 
     Public Shared Async Function ProcessMessageResponse(chatId As Long, userText As String, Optional resourceUse As SilaAiResourceUse = Nothing) As Task(Of TelegramResponse)
         Dim result = Await ProcessMessage(chatId, userText, resourceUse).ConfigureAwait(False)
-        Return SilaTelegramResponseBuilder.Build(result)
+        Return VelratoTelegramResponseBuilder.Build(result)
     End Function
 
 End Class

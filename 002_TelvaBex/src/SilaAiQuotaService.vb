@@ -252,7 +252,7 @@ Public NotInheritable Class SilaAiQuotaService
         Try
             ' Any key source other than "settings", or a failure reading it, is treated as the
             ' built-in gateway key.
-            usingGateway = SilaAiProviderSettings.ApiKeySource() <> "settings"
+            usingGateway = VelratoAiProviderSettings.ApiKeySource() <> "settings"
         Catch
             usingGateway = True
         End Try

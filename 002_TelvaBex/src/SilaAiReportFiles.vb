@@ -116,7 +116,7 @@ Friend NotInheritable Class SilaAiReportFiles
         ' A failure reading branch info is swallowed, and the banner falls back to the default
         ' name.
         Try
-            Dim bi = SilaBranchInfoProvider.ReadInfo(Nothing)
+            Dim bi = VelratoBranchInfoProvider.ReadInfo(Nothing)
             If bi IsNot Nothing AndAlso bi.Rows.Count > 0 Then
                 companyName = Convert.ToString(bi.Rows(0)("Titel"), CultureInfo.InvariantCulture).Trim()
                 companyLogoPath = Convert.ToString(bi.Rows(0)("ImagePath"), CultureInfo.InvariantCulture).Trim()

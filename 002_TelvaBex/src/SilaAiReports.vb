@@ -50,7 +50,7 @@ Public NotInheritable Class SilaAiReports
         End Try
         ' The licence check reads the messages collected during preparation, so it must run after
         ' PrepareForUser.
-        Dim denial = SilaAiSqlLicence.Denial(userMessages)
+        Dim denial = VelratoAiSqlLicence.Denial(userMessages)
         If denial <> "" Then
             SilaAgentReadonlySqlTool.LogQuery(ctx, safeSql, "build_report: " & purpose, False, 0, denial)
             Return SilaAgentToolResult.Fail("رُفض الاستعلام: " & denial)

@@ -43,7 +43,7 @@ Public NotInheritable Class SilaAiRouter
     ''' routing. Any other value falls through to the rules and then the classifier.
     ''' </summary>
     Public Shared Async Function PickAsync(text As String, hasAttachments As Boolean, hasHistory As Boolean) As Task(Of Choice)
-        Select Case SilaAiProviderSettings.RoutingMode
+        Select Case VelratoAiProviderSettings.RoutingMode
             Case 1
                 Return New Choice With {.Model = SonnetModel, .Effort = "medium", .Reason = "setting"}
             Case 2

@@ -173,7 +173,7 @@ Public NotInheritable Class SilaAiSavedReports
         ' used.
         If format = "" Then format = definition.Value(Of String)("format")
         If definition.Value(Of String)("type") = "catalog" Then
-            Dim webSession = SilaAiEngine.TurnWebSession
+            Dim webSession = VelratoAiEngine.TurnWebSession
             ' Catalog reports need the web session of the current turn. Guid.Empty means there
             ' is none.
             If webSession = Guid.Empty Then

@@ -266,10 +266,10 @@ Public NotInheritable Class SilaAiSchedules
         End Using
         ' The previous value is restored in Finally so the engine thread does not keep pointing at
         ' this temporary session.
-        Dim prev As Guid = SilaAiEngine.TurnWebSession
+        Dim prev As Guid = VelratoAiEngine.TurnWebSession
         Try
             SilaAiBriefing.InUserContext(uno, Function(ctx)
-                                                  SilaAiEngine.TurnWebSession = session
+                                                  VelratoAiEngine.TurnWebSession = session
                                                   ' Rights are checked again at run time, because the
                                                   ' user's tools may have changed since the schedule
                                                   ' was added.
@@ -294,7 +294,7 @@ Public NotInheritable Class SilaAiSchedules
                                                   Return True
                                               End Function)
         Finally
-            SilaAiEngine.TurnWebSession = prev
+            VelratoAiEngine.TurnWebSession = prev
             ' ألغِ الجلسة المؤقتة فور الانتهاء.
             Using cn As New SqlConnection(connectionString)
                 cn.Open()

@@ -62,13 +62,13 @@ Public NotInheritable Class SilaAiTools
                 _own = New List(Of SilaAgentTool) From
                 {
                     BusinessPulse(), TopRanking(), SqlQuery(), DraftDocument(), SilaAiKnowledge.Tool(),
-                    SilaAiDocumentSender.Tool(), SilaAiInsights.Tool(), SilaAiCompanyMemory.RememberTool(),
-                    SilaAiCompanyMemory.ForgetTool(), SilaAiUsage.Tool(),
+                    SilaAiDocumentSender.Tool(), VelratoAiInsights.Tool(), VelratoAiCompanyMemory.RememberTool(),
+                    VelratoAiCompanyMemory.ForgetTool(), VelratoAiUsage.Tool(),
                     SilaAiDocumentTools.DraftTool(), SilaAiDocumentTools.ConfirmTool(), SilaAiDocumentTools.PendingTool(),
                     SilaAiReports.BuildTool(), SilaAiCatalogReports.Tool(), SilaAiSavedReports.Tool(),
-                    SilaAiAnalytics.AnalyzeTool(), SilaAiAnalytics.ChartTool(), SilaAiCapabilities.Tool(),
+                    SilaAiAnalytics.AnalyzeTool(), SilaAiAnalytics.ChartTool(), VelratoAiCapabilities.Tool(),
                     SilaAiCollection.Tool(), SilaAiAnalytics.ReorderTool(), SilaAiAudit.Tool(),
-                    SilaAiWorkOrders.Tool(), SilaAiBriefing.Tool(), SilaAiSchedules.Tool()
+                    VelratoAiWorkOrders.Tool(), SilaAiBriefing.Tool(), SilaAiSchedules.Tool()
                 }
             End If
             Return _own
@@ -463,7 +463,7 @@ Public NotInheritable Class SilaAiTools
                   " FROM dbo.TblFatora f JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType" &
                   " JOIN dbo.TblFatoraHaraka h ON h.FatoraID=f.FatoraID AND h.DocumentType=f.DocumentType" &
                   " LEFT JOIN dbo.TblItem i ON i.ItemID=h.ItemID" &
-                  SilaInvoiceProfitCalculationService.BuildSalesLineAllocationApply("f", "h", "profitLine") &
+                  VelratoInvoiceProfitCalculationService.BuildSalesLineAllocationApply("f", "h", "profitLine") &
                   " WHERE s.DocumentType IN (" & sign.ToString(CultureInfo.InvariantCulture) & "," &
                   returnType.ToString(CultureInfo.InvariantCulture) & ")" &
                   " AND ISNULL(f.Del,0)<>1 AND ISNULL(f.DocumentWait,1)<>1 AND ISNULL(h.HideRow,0)<>1" &
@@ -584,11 +584,11 @@ Public NotInheritable Class SilaAiTools
     Friend Shared Function SqlAvailable(ctx As SilaAgentToolContext) As Boolean
         If ctx Is Nothing Then Return False
         ' The explicit switch-off is checked first, so it blocks even group 1.
-        If SilaAiEngine.FreeSqlExplicitlyOff() Then Return False
+        If VelratoAiEngine.FreeSqlExplicitlyOff() Then Return False
         ' Group 1 is always allowed unless switched off. Other sessions are blocked when
         ' ReadonlySqlMode is 1, and otherwise need a non-zero AllowTelegramFreeSql value.
         If ctx.Session.GroupNo = 1 Then Return True
-        If SilaAiProviderSettings.ReadonlySqlMode = 1 Then Return False
+        If VelratoAiProviderSettings.ReadonlySqlMode = 1 Then Return False
         Return SilaTelegramAuthService.GetSecurityValue(
             ctx.Session, "AllowTelegramFreeSql", 0) <> 0
     End Function
@@ -676,7 +676,7 @@ Public NotInheritable Class SilaAiTools
         Try
             ' In document mode this tool always fails with a pointer to draft_documents, before
             ' anything is cleared or checked.
-            If SilaAiDocumentRegistry.DocumentModeOn() Then _
+            If VelratoAiDocumentRegistry.DocumentModeOn() Then _
                 Return SilaAgentToolResult.Fail(
                     "استعمل draft_documents (kind=" & kind &
                     ") بدل draft_document: ينشئ المستند ويعتمده بقواعد شاشته.")
@@ -697,7 +697,7 @@ Public NotInheritable Class SilaAiTools
                     ' An amount of 0 or an unparsable amount still goes through as 0.
                     If party <= 0 Then _
                         Return SilaAgentToolResult.Fail("حدد حساب الطرف برقمه (find_account) قبل المسودة.")
-                    warning = SilaAiInsights.DraftWarning(ctx, party, amount)
+                    warning = VelratoAiInsights.DraftWarning(ctx, party, amount)
                     ' The account arguments are in opposite order for the two kinds: cash before
                     ' party for a receipt, party before cash for a payment. A cash value of 0 is
                     ' passed through as it is.
@@ -712,12 +712,12 @@ Public NotInheritable Class SilaAiTools
                     If Not SilaPermissionService.IsFeatureAllowedForSession(
                         ctx.Session, "journal") Then _
                         Return SilaAgentToolResult.Fail("لا تملك صلاحية إنشاء القيود.")
-                    Dim lines As New List(Of SilaJournalEntryService.StructuredLine)
+                    Dim lines As New List(Of VelratoJournalEntryService.StructuredLine)
                     Dim arr = TryCast(args("lines"), JArray)
                     If arr IsNot Nothing Then
                         ' Array entries that are not objects are skipped silently.
                         For Each l As JObject In arr.OfType(Of JObject)()
-                            lines.Add(New SilaJournalEntryService.StructuredLine() With {
+                            lines.Add(New VelratoJournalEntryService.StructuredLine() With {
                                 .Side = SilaAgentText.Str(l, "side"),
                                 .AccountId = CInt(SilaAgentText.Int(l, "account_id", 0)),
                                 .Amount = DecimalArg(l, "amount"),
@@ -727,9 +727,9 @@ Public NotInheritable Class SilaAiTools
                     End If
                     ' The warning looks only at the first journal line's account and amount.
                     ' Balancing is not checked here.
-                    If lines.Count > 0 Then warning = SilaAiInsights.DraftWarning(
+                    If lines.Count > 0 Then warning = VelratoAiInsights.DraftWarning(
                         ctx, lines(0).AccountId, lines(0).Amount)
-                    r = SilaJournalEntryService.StartStructuredDraft(
+                    r = VelratoJournalEntryService.StartStructuredDraft(
                         ctx.ChatId, lines, note, ctx.LogContext)
                 Case "sales_invoice", "purchase_invoice"
                     If Not SilaPermissionService.IsFeatureAllowedForSession(
@@ -752,7 +752,7 @@ Public NotInheritable Class SilaAiTools
                     ' التحذير يُحسب فقط حين تكون أسعار كل السطور معروفة.
                     If lines.Count > 0 AndAlso
                         lines.All(Function(l) l.Price.HasValue) Then _
-                        warning = SilaAiInsights.DraftWarning(
+                        warning = VelratoAiInsights.DraftWarning(
                             ctx, SilaAgentText.Int(args, "account_id", 0),
                             lines.Sum(Function(l) l.Quantity * l.Price.Value) -
                             DecimalArg(args, "discount"))

@@ -48,7 +48,7 @@ Public NotInheritable Class SilaArchiveAudioLauncher
         If definition IsNot Nothing Then store.SourceKey = definition.Key
         ' The byte limit is 100 MiB (104857600 = 100 × 1048576) for archive recordings and 20 MiB
         ' (20971520) for service recordings.
-        Dim draft = New VelratoAudioDraft With {.CompanyKey = VelratoAudioDraft.CompanyIdentity(source.ConnectionString), .UserID = source.UserID, .Storage = CInt(coreReference.Storage), .DocumentID = coreReference.DocumentID, .DocumentType = coreReference.DocumentType, .ServiceID = If(currentService Is Nothing, Guid.Empty, currentService.MedicalServiceID), .GroupName = SilaArchiveGroups.Normalize(group), .ByteLimit = If(currentService Is Nothing, 104857600L, 20971520L)}
+        Dim draft = New VelratoAudioDraft With {.CompanyKey = VelratoAudioDraft.CompanyIdentity(source.ConnectionString), .UserID = source.UserID, .Storage = CInt(coreReference.Storage), .DocumentID = coreReference.DocumentID, .DocumentType = coreReference.DocumentType, .ServiceID = If(currentService Is Nothing, Guid.Empty, currentService.MedicalServiceID), .GroupName = VelratoArchiveGroups.Normalize(group), .ByteLimit = If(currentService Is Nothing, 104857600L, 20971520L)}
         Dim form = New FrmArchiveAudio
         form.Configure(draft, caption & " / " & If(draft.GroupName = "", "بدون مجموعة", draft.GroupName), precheck, Function(recording) As Long
                                                                                                                        ' The form can stay open for a long time, so the

@@ -57,7 +57,7 @@ Public Class SilaArchivePrincipal
     groupRow = groups.Rows(0)
     ' A subject is built only for a user other than the current session user. Otherwise Nothing
     ' goes to the evaluator.
-    If user <> SilaWorkspaceAuthorizationService.CurrentUserNumber() Then
+    If user <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() Then
       subject = SilaPermissionSubject.ForUser(user, SilaPermissionDiagnostics.LoadLegacyRow(user, Nothing), SilaPermissionEvaluator.LoadSnapshot(user))
     End If
   End Sub

@@ -9,13 +9,13 @@ Public NotInheritable Class SilaArchiveCenterRuntime
     End Function
 
     Public Shared Function CreateStore() As VelratoArchiveCenterStore
-        Dim source = SilaDocumentClassificationRuntime.DisplaySource(MedicalClinicalSql.ConnectionString())
+        Dim source = VelratoDocumentClassificationRuntime.DisplaySource(MedicalClinicalSql.ConnectionString())
         Dim user = MedicalClinicalSql.UserNo()
         Dim session = VelratoSessionContext.Current
         Return New VelratoArchiveCenterStore(
             source,
             user,
-            Function(name) SilaModuleAccessService.PermissionAvailable(name) AndAlso SilaModuleAccessService.PermissionLicenseAllowed(name, False),
+            Function(name) VelratoModuleAccessService.PermissionAvailable(name) AndAlso VelratoModuleAccessService.PermissionLicenseAllowed(name, False),
             Sub()
                 ' The session, user and source were captured when the store was created, so this
                 ' reference comparison fails once SilaSessionContext.Current has been replaced,
@@ -24,7 +24,7 @@ Public NotInheritable Class SilaArchiveCenterRuntime
                 ' The source is compared ordinally to the value captured at creation, so a company
                 ' switch that changes the connection string makes this store unusable.
                 If MedicalClinicalSql.UserNo() <> user OrElse
-                   Not String.Equals(source, SilaDocumentClassificationRuntime.DisplaySource(MedicalClinicalSql.ConnectionString()), StringComparison.Ordinal) Then
+                   Not String.Equals(source, VelratoDocumentClassificationRuntime.DisplaySource(MedicalClinicalSql.ConnectionString()), StringComparison.Ordinal) Then
                     Throw New UnauthorizedAccessException("تغير المستخدم أو الشركة؛ افتح الأرشيف من جديد.")
                 End If
                 If Not GlobalVariables.FormAccess("الأرشيف الالكتروني", False) Then
@@ -106,7 +106,7 @@ Public NotInheritable Class SilaArchiveCenterRuntime
             form.Show(owner)
         ElseIf file.SourceKey = "account" Then
             Dim form = SilaAccountScreens.CreateChart()
-            SilaFormPlacement.CenterOnOwner(form, owner, False)
+            VelratoFormPlacement.CenterOnOwner(form, owner, False)
             form.Show(owner)
             ' The form may already be disposed after Show, so the record is opened only while it
             ' is still alive.

@@ -199,7 +199,7 @@ Public NotInheritable Class SilaArchiveIndexRuntime
                         Using save = SilaArchiveSql.ArchiveCommand(lease, transaction,
                             "DELETE dbo.TblArchiveSearchPart WHERE JobID=@job AND Position=@position; INSERT dbo.TblArchiveSearchPart(JobID,Position,Location,OriginalText,SearchText,IsOcr,Confidence) VALUES(@job,@position,@location,@text,@normalized,@ocr,@confidence)",
                             "@job", jobID, "@position", part.Position, "@location", part.Location, "@text", part.Text,
-                            "@normalized", SilaArchiveSearchText.Normalize(part.Text), "@ocr", part.IsOcr, "@confidence", part.Confidence)
+                            "@normalized", VelratoArchiveSearchText.Normalize(part.Text), "@ocr", part.IsOcr, "@confidence", part.Confidence)
                             save.ExecuteNonQuery()
                         End Using
                     Next

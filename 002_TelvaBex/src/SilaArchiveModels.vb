@@ -432,8 +432,8 @@ Public NotInheritable Class SilaArchiveStore
             Return empty
         End If
         Using c = OpenConnection()
-            SilaArchiveGroups.EnsureSchema(c)
-            Return SilaArchiveGroups.Read(c, Nothing, DocumentID, DocumentType, serviceId)
+            VelratoArchiveGroups.EnsureSchema(c)
+            Return VelratoArchiveGroups.Read(c, Nothing, DocumentID, DocumentType, serviceId)
         End Using
     End Function
 
@@ -442,11 +442,11 @@ Public NotInheritable Class SilaArchiveStore
         If StorageKind = 1 Then Throw New InvalidOperationException("أدر المجلدات العامة من الأرشيف الكامل.")
         If DocumentID <= 0 OrElse DocumentType <= 0 Then Throw New InvalidOperationException("حدد سجلًا محفوظًا أولًا.")
         Using c = OpenConnection()
-            SilaArchiveGroups.EnsureSchema(c)
+            VelratoArchiveGroups.EnsureSchema(c)
             Using tx = c.BeginTransaction(IsolationLevel.Serializable)
                 Demand(c, tx, "Edit")
                 DemandSourceMutation(c, tx, 0L)
-                SilaArchiveGroups.Change(c, tx, DocumentID, DocumentType, Guid.Empty,
+                VelratoArchiveGroups.Change(c, tx, DocumentID, DocumentType, Guid.Empty,
                     userNo, action, name, replacement, selected)
                 SilaArchiveReviewStore.RecordEvent(c, tx, DocumentID, DocumentType, Guid.Empty,
                     0L, userNo, "إدارة المجلدات", action & ": " & name & " → " & replacement, 0)

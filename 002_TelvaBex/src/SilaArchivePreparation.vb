@@ -2,7 +2,7 @@ Friend Module SilaArchivePreparation
     Friend Async Function QueueAsync(entry As SilaArchiveEntry, store As VelratoArchiveCenterStore, storage As SilaArchiveStorageKind,
                                      Optional revision As Guid = Nothing) As Task
         ' Audio files, entries not flagged for preparation, and unsaved entries are never queued.
-        If SilaArchiveAudioPlayer.Supports(entry.FileName) OrElse Not entry.PrepareContent OrElse entry.IDNumber <= 0 Then Return
+        If VelratoArchiveAudioPlayer.Supports(entry.FileName) OrElse Not entry.PrepareContent OrElse entry.IDNumber <= 0 Then Return
         Try
             Dim archive = If(store, SilaArchiveCenterRuntime.CreateStore())
             Await Task.Run(CType(Sub()

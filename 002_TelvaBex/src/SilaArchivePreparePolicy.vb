@@ -331,7 +331,7 @@ Public NotInheritable Class SilaArchivePhoneUpload
     Private Shared Sub QueuePreparation(entry As SilaArchiveEntry, documentId As Long, documentType As Long)
         ' Nothing is queued when preparation is off, when the file has no stored ID, or for audio
         ' files.
-        If Not entry.PrepareContent OrElse entry.IDNumber <= 0 OrElse SilaArchiveAudioPlayer.Supports(entry.FileName) Then Return
+        If Not entry.PrepareContent OrElse entry.IDNumber <= 0 OrElse VelratoArchiveAudioPlayer.Supports(entry.FileName) Then Return
         ' Indexing is best-effort. A failure here does not stop the file from being marked done.
         Try
             Dim store = SilaArchiveCenterRuntime.CreateStore()

@@ -77,7 +77,7 @@ Public NotInheritable Class SilaArchiveReviewStore
     Public Shared Function HasPermission(c As SqlConnection, tx As SqlTransaction, userId As Long, permission As String) As Boolean
         If Not PermissionNames.Contains(permission) Then Return False
         If userId = 0 Then Return True
-        If userId = SilaWorkspaceAuthorizationService.CurrentUserNumber() Then
+        If userId = VelratoWorkspaceAuthorizationService.CurrentUserNumber() Then
             If permission.Equals("ChArchiveEdit", StringComparison.OrdinalIgnoreCase) Then
                 Return SilaPermissionEvaluator.Evaluate("archive.file.edit", False).ExecuteAllowed
             Else

@@ -218,7 +218,7 @@ Public NotInheritable Class SilaAssistantGateway
                       "أعدت طلب تجهيز الملفات للمستندات المحفوظة نفسها.",
                       "لا توجد ملفات قابلة لإعادة التجهيز في هذا الرد.")
         ' Records the retry as its own turn, with the fixed choice text and no tool calls.
-        SilaAgentConversationStore.SaveTurn(SilaAiChannelPolicy.ChatIdForWebUser(request.UserNo), session, 0,
+        SilaAgentConversationStore.SaveTurn(VelratoAiChannelPolicy.ChatIdForWebUser(request.UserNo), session, 0,
             "اخترت: «إعادة تجهيز الملفات المتعذرة»", New List(Of SilaAiToolCall), text,
             request.TurnId.ToString("D"), 0, 0, 0D, 0, RetryPdfAction)
         Return New TelegramResponse With {.Text = text}
@@ -374,7 +374,7 @@ Public NotInheritable Class SilaAssistantGateway
             text = Regex.Replace(text, "<br\s*/?>", vbLf, RegexOptions.IgnoreCase)
             text = WebUtility.HtmlDecode(Regex.Replace(text, "<[^>]+>", ""))
         End If
-        text = SilaAiChannelText.ForChannel(chatId, text).Trim()
+        text = VelratoAiChannelText.ForChannel(chatId, text).Trim()
         If text.Length > MaxReplyChars Then
             text = text.Substring(0, MaxReplyChars).TrimEnd() & "…"
         End If
@@ -412,7 +412,7 @@ Public NotInheritable Class SilaAssistantGateway
                 ' the framed ActionKeys string. Posting actions and data over 400 characters never
                 ' reach the browser.
                 If data <> "" AndAlso data.Length <= 400 AndAlso Not data.Contains(ActionKeySeparator) AndAlso Not IsPostingAction(data) Then
-                    Dim label = SilaAiChannelText.ForChannel(9007199254740993L, If(button.Text, "").Trim())
+                    Dim label = VelratoAiChannelText.ForChannel(9007199254740993L, If(button.Text, "").Trim())
                     ' A button with an empty label shows its data instead.
                     If label = "" Then label = data
                     row.Add(New JObject(New JProperty("label", label), New JProperty("data", data)))
@@ -478,7 +478,7 @@ Public NotInheritable Class SilaAssistantGateway
                 Dim document As New JObject(
                     New JProperty("print_job_id", jobId.ToString("D")),
                     New JProperty("file_name", fileName),
-                    New JProperty("caption", SilaAiChannelText.ForChannel(9007199254740993L, If(attachment.DocumentCaption, ""))))
+                    New JProperty("caption", VelratoAiChannelText.ForChannel(9007199254740993L, If(attachment.DocumentCaption, ""))))
                 If extension = ".xlsx" Then document("format") = New JValue("xlsx")
                 If extension = ".pdf" AndAlso attachment.NativeSilaReport Then document("source") = New JValue("sila")
                 documents.Add(document)
@@ -828,7 +828,7 @@ Public NotInheritable Class SilaAssistantGateway
         markStage("attachments")
         If Not SilaTelegramAccessGuard.StillAllowedForWeb(request.UserNo) Then Return Fail(result, "WEB_ASSISTANT_DENIED", watch)
         markStage("allowed")
-        Dim chatId = SilaAiChannelPolicy.ChatIdForWebUser(request.UserNo)
+        Dim chatId = VelratoAiChannelPolicy.ChatIdForWebUser(request.UserNo)
         Dim logContext = SilaAiRuntimeLogger.CreateContext(chatId, If(isAction, "", input),
                                                            If(isAction, "web_callback", "web_message"), If(isAction, input, ""))
         logContext.RequestId = request.TurnId.ToString("D")
@@ -842,7 +842,7 @@ Public NotInheritable Class SilaAssistantGateway
         End If
         markStage("licence")
         ' Actions and question-mark inputs consume no daily usage and skip the quota check.
-        If Not isAction AndAlso Not SilaAiCapabilities.IsQuestionMark(input) Then
+        If Not isAction AndAlso Not VelratoAiCapabilities.IsQuestionMark(input) Then
             Dim usage = Await SilaTelegramUsageLimitService.CheckAndConsumeAsync(chatId, chatId, request.UserNo, 100, logContext, 500000L).ConfigureAwait(False)
             If usage IsNot Nothing AndAlso Not usage.Allowed Then Return Fail(result, "WEB_ASSISTANT_QUOTA", watch)
             markStage("daily_limit")
@@ -851,7 +851,7 @@ Public NotInheritable Class SilaAssistantGateway
             markStage("quota")
         End If
 
-        Dim usesClaude = SilaAiProviderSettings.UsesClaudeEngine
+        Dim usesClaude = VelratoAiProviderSettings.UsesClaudeEngine
         Dim nativeAttachments As New List(Of SilaAssistantAttachmentReader.Attachment)()
         Dim attachmentBlock = ""
         If attachments.Count > 0 Then
@@ -895,13 +895,13 @@ Public NotInheritable Class SilaAssistantGateway
             ledger.PartialSink = Sub(partialText) WritePartial(connectionString, turnId, partialText)
         End If
         Dim previousLedger = SilaAgentCommitments.SetCurrent(ledger)
-        Dim previousAttachments = SilaAiEngine.TurnAttachments
-        SilaAiEngine.TurnAttachments = nativeAttachments
+        Dim previousAttachments = VelratoAiEngine.TurnAttachments
+        VelratoAiEngine.TurnAttachments = nativeAttachments
         ' May be Guid.Empty. Then PDFs are refused with "no_session" and report PDF buttons are
         ' removed.
         Dim webSession = TurnSession(connectionString, request.TurnId, request.UserNo)
-        Dim previousWebSession = SilaAiEngine.TurnWebSession
-        SilaAiEngine.TurnWebSession = webSession
+        Dim previousWebSession = VelratoAiEngine.TurnWebSession
+        VelratoAiEngine.TurnWebSession = webSession
         Dim sourceLabel = If(isAction, ButtonLabel(connectionString, request.UserNo, request.SourceTurnId, input), "")
         Dim artifactStamp As SilaAiArtifactAuthority.Snapshot = Nothing
         Dim response As TelegramResponse = Nothing
@@ -917,15 +917,15 @@ Public NotInheritable Class SilaAssistantGateway
                         Return RetryFailedPdfs(connectionString, request, ledger, session)
                     End If
                     If isAction Then
-                        Dim actionResult = Await SilaAiEngine.HandleActionAsync(chatId, input, sourceLabel, resourceUse, logContext).ConfigureAwait(False)
-                        Return SilaTelegramResponseBuilder.Build(actionResult)
+                        Dim actionResult = Await VelratoAiEngine.HandleActionAsync(chatId, input, sourceLabel, resourceUse, logContext).ConfigureAwait(False)
+                        Return VelratoTelegramResponseBuilder.Build(actionResult)
                     End If
-                    Dim messageResult = Await SilaAiEngine.HandleAsync(chatId, input, resourceUse, logContext).ConfigureAwait(False)
-                    Return SilaTelegramResponseBuilder.Build(messageResult)
+                    Dim messageResult = Await VelratoAiEngine.HandleAsync(chatId, input, resourceUse, logContext).ConfigureAwait(False)
+                    Return VelratoTelegramResponseBuilder.Build(messageResult)
                 End Function).ConfigureAwait(False)
         Catch ex As UnauthorizedAccessException
             Return Fail(result, "WEB_ASSISTANT_DENIED", watch)
-        Catch ex As SilaAiQuotaException
+        Catch ex As VelratoAiQuotaException
             Return Fail(result, If(String.Equals(ex.ReasonCode, "monthly_limit_reached", StringComparison.Ordinal),
                                    "WEB_ASSISTANT_QUOTA_MONTH", "WEB_ASSISTANT_QUOTA"), watch)
         Catch ex As Exception
@@ -937,8 +937,8 @@ Public NotInheritable Class SilaAssistantGateway
             _attachmentBlock.Value = previousAttachmentBlock
             _screenContext.Value = previousScreenContext
             SilaAgentCommitments.SetCurrent(previousLedger)
-            SilaAiEngine.TurnAttachments = previousAttachments
-            SilaAiEngine.TurnWebSession = previousWebSession
+            VelratoAiEngine.TurnAttachments = previousAttachments
+            VelratoAiEngine.TurnWebSession = previousWebSession
         End Try
         If response Is Nothing Then Return Fail(result, "WEB_ASSISTANT_FAILED", watch)
         markStage("engine")
@@ -997,7 +997,7 @@ Public NotInheritable Class SilaAssistantGateway
         text = Regex.Replace(text, "OUTCOME:\s*[a-z_]*", "", RegexOptions.IgnoreCase).Trim()
         Dim missingPdf = MissingPdfText(ledger)
         If missingPdf <> "" Then text = text & vbLf & vbLf & missingPdf
-        Dim suggestions As New JArray(ledger.Suggestions.Select(Function(s) SilaAiChannelText.ForChannel(chatId, s)).ToArray())
+        Dim suggestions As New JArray(ledger.Suggestions.Select(Function(s) VelratoAiChannelText.ForChannel(chatId, s)).ToArray())
         Dim reply As New JObject(
             New JProperty("v", 1),
             New JProperty("artifact_authority", SilaAiArtifactAuthority.ToMetadata(artifactStamp)),

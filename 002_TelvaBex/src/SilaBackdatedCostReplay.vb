@@ -461,7 +461,7 @@ Public NotInheritable Class SilaBackdatedCostReplay
                 ' When the service owns re-costing, every noted document goes back through
                 ' ScheduleIfLater instead of running here. A failed check falls back to local
                 ' replay.
-                serviceOwnsRechain = SilaServiceJobClient.ShouldUseService(connectionString, "stock.cost.backdated")
+                serviceOwnsRechain = VelratoServiceJobClient.ShouldUseService(connectionString, "stock.cost.backdated")
             Catch
                 serviceOwnsRechain = False
             End Try
@@ -563,7 +563,7 @@ Public NotInheritable Class SilaBackdatedCostReplay
         Dim cached As Tuple(Of DateTime, Boolean) = Nothing
         ' Both results are cached for 60 seconds; ResetSwitchCache forces a re-read.
         If SwitchCache.TryGetValue(connectionString, cached) AndAlso (DateTime.UtcNow - cached.Item1).TotalSeconds < 60.0 Then Return cached.Item2
-        Dim enabled = SilaServiceJobRepository.KindEnabled(connectionString, "stock.cost.backdated")
+        Dim enabled = VelratoServiceJobRepository.KindEnabled(connectionString, "stock.cost.backdated")
         SwitchCache(connectionString) = Tuple.Create(DateTime.UtcNow, enabled)
         Return enabled
     End Function
@@ -593,13 +593,13 @@ Public NotInheritable Class SilaBackdatedCostReplay
         Catch
         End Try
         Try
-            If SilaServiceJobClient.ShouldUseService(connectionString, "stock.cost.backdated") Then
-                If SilaServiceJobRepository.Enqueue(connectionString,
+            If VelratoServiceJobClient.ShouldUseService(connectionString, "stock.cost.backdated") Then
+                If VelratoServiceJobRepository.Enqueue(connectionString,
                                                     "stock.cost.backdated",
                                                     "doc:" & sheet.ToString(CultureInfo.InvariantCulture) & ":" & invoice.ToString(CultureInfo.InvariantCulture),
                                                     Nothing, 2, userID, Environment.MachineName) > 0 Then
                     Threading.Interlocked.Increment(ScheduledQueueCount)
-                ElseIf SilaServiceJobRepository.IsWorkerAlive(connectionString, 180) Then
+                ElseIf VelratoServiceJobRepository.IsWorkerAlive(connectionString, 180) Then
                     RecordNoticeBestEffort(connectionString, invoice, sheet, userID,
                         "تعذر إدراج مهمة إعادة تكلفة الحركات اللاحقة في طابور الخدمة. راجع خدمة سيلا ثم أعد حفظ المستند.")
                 Else
@@ -1063,7 +1063,7 @@ Public NotInheritable Class SilaBackdatedCostReplay
         Using con As New SqlConnection(connectionString)
             con.Open()
             Using tx = con.BeginTransaction(IsolationLevel.Serializable)
-                Dim user = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+                Dim user = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
                 ' Only this user's reminders of this kind are completed; a negative user number
                 ' becomes 0. AddCenterRows lists states 0, 1 and 3, so state 2 removes the
                 ' reminder from the center.
@@ -1082,7 +1082,7 @@ Public NotInheritable Class SilaBackdatedCostReplay
         Try
             Using con As New SqlConnection(connectionString)
                 con.Open()
-                Dim user = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+                Dim user = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
                 If user < 0 Then Exit Sub
                 ' A reminder is due when its snooze time, or its fire time if not snoozed, is
                 ' before the start of the day after dueLimit, so it covers all of dueLimit's date.

@@ -16,7 +16,7 @@ Public NotInheritable Class SilaBarcodeResolver
         Dim result As New SilaEntityResolutionResult("barcode", barcodeText)
         ' Digits are converted to Western form before matching. Blank input returns a result with
         ' no entity and no suggestions.
-        Dim cleanBarcode As String = SilaCanonicalTerms.NormalizeDigitsToWestern(If(barcodeText, "")).Trim()
+        Dim cleanBarcode As String = VelratoCanonicalTerms.NormalizeDigitsToWestern(If(barcodeText, "")).Trim()
         If cleanBarcode = "" Then Return result
 
         ' The stored barcode is converted to NVARCHAR(100) to compare as text with a parameter of

@@ -358,9 +358,9 @@ Public NotInheritable Class SilaBookService
         ' Runs only after a successful commit. On an exception the transaction is rolled back when
         ' disposed, and no cache is cleared.
         SilaPermissionEvaluator.Invalidate()
-        SilaBranchScope.Invalidate()
-        SilaReadOnlyDataLoader.ClearSessionCache()
-        SilaWorkspaceReferenceCache.Invalidate()
+        VelratoBranchScope.Invalidate()
+        VelratoReadOnlyDataLoader.ClearSessionCache()
+        VelratoWorkspaceReferenceCache.Invalidate()
         Return changed
     End Function
 

@@ -312,7 +312,7 @@ Public NotInheritable Class SilaBranchBinding
 
             ' A mismatch never reaches this line, so a saved mark is never replaced by a different
             ' one here.
-            SilaBranchProfileStore.NoteMark(profile.CompanyDatabase,
+            VelratoBranchProfileStore.NoteMark(profile.CompanyDatabase,
                 Result.CopyMark)
         End If
 

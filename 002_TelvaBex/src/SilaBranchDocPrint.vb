@@ -167,7 +167,7 @@ Public NotInheritable Class SilaBranchDocPrint
     Public Shared Function OfWorkOrder(fields As IDictionary(Of String, String),
                                        costLines As IEnumerable(Of String)) As String
         Dim sb As New StringBuilder("SILA-WORKORDER-PRINT-V1")
-        For Each carried As SilaWorkOrderCardField In SilaWorkOrderCardService.CarriedFields
+        For Each carried As SilaWorkOrderCardField In VelratoWorkOrderCardService.CarriedFields
             Dim v As String = Nothing
             ' A missing field and an empty field digest alike, because both are left out. A
             ' Nothing dictionary gives the header and "--" only.
@@ -200,7 +200,7 @@ Public NotInheritable Class SilaBranchDocPrint
         Dim costLines As List(Of String) = Nothing
         ' CurrentState returning False yields an empty string, as Compute does for a missing
         ' document.
-        If Not SilaWorkOrderCardService.CurrentState(c, tx, workOrderId, fields, costLines) Then
+        If Not VelratoWorkOrderCardService.CurrentState(c, tx, workOrderId, fields, costLines) Then
             Return String.Empty
         End If
         Return OfWorkOrder(fields, costLines)

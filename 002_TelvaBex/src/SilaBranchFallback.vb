@@ -150,7 +150,7 @@ Public NotInheritable Class SilaBranchFallback
             ByVal ask As Func(Of Boolean),
             ByVal switchToLocal As Action, ByVal markLost As Action(Of Boolean)) _
             As VelratoOfflineLossCoordinator
-        Return New VelratoOfflineLossCoordinator(New SilaOfflineLossEnvironment With {
+        Return New VelratoOfflineLossCoordinator(New VelratoOfflineLossEnvironment With {
             .Eligible = eligible,
             .HasOfflineData = Function() True,
             .AutomaticMode = Function() False,
@@ -172,9 +172,9 @@ Public NotInheritable Class SilaBranchFallback
     ''' </summary>
     Public Shared Function CompanyTableFromProfiles(
             ByVal template As DataTable) As DataTable
-        If template Is Nothing OrElse Not SilaBranchProfileStore.HasAny() Then Return Nothing
+        If template Is Nothing OrElse Not VelratoBranchProfileStore.HasAny() Then Return Nothing
         Dim t As DataTable = template.Clone()
-        For Each p As SilaBranchLocalProfile In SilaBranchProfileStore.ListAll()
+        For Each p As SilaBranchLocalProfile In VelratoBranchProfileStore.ListAll()
             ' A blank company name falls back to the database name.
             t.Rows.Add(If(String.IsNullOrWhiteSpace(p.CompanyName),
                 p.CompanyDatabase, p.CompanyName), p.CompanyDatabase)
@@ -195,7 +195,7 @@ Public NotInheritable Class SilaBranchFallback
         End If
         _returnSuccesses += 1
         If _returnSuccesses = ReturnProbesNeeded Then
-            SilaBranchOutboxUpload.NoteCompanyBack()
+            VelratoBranchOutboxUpload.NoteCompanyBack()
             Return True
         End If
         Return False
@@ -345,7 +345,7 @@ Public NotInheritable Class SilaBranchFallback
         Try
             ' Captures only online sign-ins, so the remembered password always comes from the
             ' company server.
-            If SilaConnectionSettings.LocalCopyActive Then Return
+            If VelratoConnectionSettings.LocalCopyActive Then Return
             Dim userNo As Long = CLng(OBJ.ToDec(User, Nothing))
             Dim name As String = If(UserCaption, String.Empty).Trim()
             Dim password As String = String.Empty
@@ -490,7 +490,7 @@ Public NotInheritable Class SilaBranchFallback
         Try
             If OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing OrElse
                 String.IsNullOrWhiteSpace(OBJ.SQLconn.ConnectionString) Then Return False
-            Return SilaInvoiceApprovalLedger.PendingCount(OBJ.SQLconn.ConnectionString) > 0
+            Return VelratoInvoiceApprovalLedger.PendingCount(OBJ.SQLconn.ConnectionString) > 0
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             Return False
         End Try
@@ -545,13 +545,13 @@ Public NotInheritable Class SilaBranchFallback
 
     Public Shared Sub EnsureLocalOutboxHost()
         Try
-            If Not SilaBranchProfileStore.HasAny() Then Return
+            If Not VelratoBranchProfileStore.HasAny() Then Return
             ' Uses the local copy's company database while a copy is active, otherwise the current
             ' database.
             Dim profile As SilaBranchLocalProfile =
-                SilaBranchProfileStore.TryLoad(
-                    If(SilaConnectionSettings.LocalCopyActive,
-                       SilaConnectionSettings.LocalCopy.CompanyDatabase,
+                VelratoBranchProfileStore.TryLoad(
+                    If(VelratoConnectionSettings.LocalCopyActive,
+                       VelratoConnectionSettings.LocalCopy.CompanyDatabase,
                        Convert.ToString(DataBaseName)))
             If profile Is Nothing OrElse Not profile.IsServerPc Then Return
             SilaBranchOutboxHost.StartIfServerPc(profile.ConnectionString(15))
@@ -565,7 +565,7 @@ Public NotInheritable Class SilaBranchFallback
         Get
             ' While on the local copy, shows the server saved before switching, unless none was
             ' saved.
-            If SilaConnectionSettings.LocalCopyActive AndAlso
+            If VelratoConnectionSettings.LocalCopyActive AndAlso
                 _priorServerName.Length > 0 Then Return _priorServerName
             Return Convert.ToString(ServerName)
         End Get
@@ -573,7 +573,7 @@ Public NotInheritable Class SilaBranchFallback
 
     Friend Shared ReadOnly Property OnlineAccessPort As String
         Get
-            If Not SilaConnectionSettings.LocalCopyActive Then Return Convert.ToString(AccessPort)
+            If Not VelratoConnectionSettings.LocalCopyActive Then Return Convert.ToString(AccessPort)
             Return _priorAccessPort
         End Get
     End Property
@@ -636,14 +636,14 @@ Public NotInheritable Class SilaBranchFallback
         ByVal opened As SqlClient.SqlConnection)
         ' Saves the online port and server only while online, so switching from one local copy to
         ' another keeps the original online values.
-        If Not SilaConnectionSettings.LocalCopyActive Then
+        If Not VelratoConnectionSettings.LocalCopyActive Then
             _priorAccessPort = Convert.ToString(AccessPort)
             _priorServerName = Convert.ToString(ServerName)
         End If
         ' Installed first, so if InstallSwitchTarget throws, the settings and globals below stay
         ' unchanged.
         InstallSwitchTarget(connectionString, opened)
-        SilaConnectionSettings.ActivateLocalCopy(profile)
+        VelratoConnectionSettings.ActivateLocalCopy(profile)
         SilaCompanyLinkState.SetSession(Nothing)
         ServerName = profile.Server
         UserID = profile.Login
@@ -662,7 +662,7 @@ Public NotInheritable Class SilaBranchFallback
         ByVal companyDatabase As String, ByVal connectionString As String,
         ByVal opened As SqlClient.SqlConnection)
         InstallSwitchTarget(connectionString, opened)
-        SilaConnectionSettings.DeactivateLocalCopy()
+        VelratoConnectionSettings.DeactivateLocalCopy()
         ResetReturnCounter()
         ' Cloud binding takes credentials from the connection string. Otherwise they come from the
         ' device settings, and the port saved when switching to local is restored.
@@ -675,9 +675,9 @@ Public NotInheritable Class SilaBranchFallback
             AccessPort = ""
             Company_db = SilaCloudRuntime.Profile.RegistryDatabase
         Else
-            ServerName = SilaConnectionSettings.server_name
-            UserID = SilaConnectionSettings.name_sa
-            UserPassword = SilaConnectionSettings.pas_sa
+            ServerName = VelratoConnectionSettings.server_name
+            UserID = VelratoConnectionSettings.name_sa
+            UserPassword = VelratoConnectionSettings.pas_sa
             AccessPort = _priorAccessPort
         End If
         DataBaseName = companyDatabase
@@ -685,8 +685,8 @@ Public NotInheritable Class SilaBranchFallback
     End Sub
 
     Public Shared Sub EndLocalSession()
-        If SilaConnectionSettings.LocalCopyActive Then
-            SilaConnectionSettings.DeactivateLocalCopy()
+        If VelratoConnectionSettings.LocalCopyActive Then
+            VelratoConnectionSettings.DeactivateLocalCopy()
             ResetReturnCounter()
         End If
     End Sub
@@ -703,7 +703,7 @@ Public NotInheritable Class SilaBranchFallback
         End If
         Dim serverConnection As String
         Try
-            serverConnection = SilaConnectionSettings.OnlineCompanyConnectionString(
+            serverConnection = VelratoConnectionSettings.OnlineCompanyConnectionString(
                 companyDatabase, seconds)
         Catch ex As Exception When TypeOf ex Is ArgumentException OrElse
             TypeOf ex Is InvalidOperationException
@@ -739,7 +739,7 @@ Public NotInheritable Class SilaBranchFallback
 
     Public Shared Async Function ProfileToOfferAtOpenAsync(
             ByVal companyDatabase As String) As Task(Of SilaBranchLocalProfile)
-        Dim profile As SilaBranchLocalProfile = SilaBranchProfileStore.TryLoad(companyDatabase)
+        Dim profile As SilaBranchLocalProfile = VelratoBranchProfileStore.TryLoad(companyDatabase)
         If profile Is Nothing Then Return Nothing
         Dim onlineResult As SilaBranchProbeResult =
             Await ProbeOnlineAsync(companyDatabase, ProbeSeconds).ConfigureAwait(False)

@@ -34,7 +34,7 @@ Public NotInheritable Class SilaBranchInboxHost
                                           path As String) As SilaOfflineFileImportResult
         Try
 
-            Return SilaOfflineFileSync.ImportAsService(companyConnectionString, path, Nothing)
+            Return VelratoOfflineFileSync.ImportAsService(companyConnectionString, path, Nothing)
 
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             ' Every failure becomes the same refused/import_failed result; the exception type is
@@ -65,7 +65,7 @@ Public NotInheritable Class SilaBranchInboxHost
                 ' counted in Devices.
                 If Not Regex.IsMatch(device, "^[0-9]{2,3}$") Then Continue For
 
-                Dim step1 = SilaOfflineSync.ProcessDeviceIfNoWorker(companyConnectionString, device, Nothing)
+                Dim step1 = VelratoOfflineSync.ProcessDeviceIfNoWorker(companyConnectionString, device, Nothing)
                 Trace.WriteLine("SILA_BRANCH_INBOX_RELAY device=" & device & " status=" &
                                 step1.Status & " processed=" & step1.Processed.ToString(CultureInfo.InvariantCulture))
                 result.Processed += step1.Processed
@@ -176,7 +176,7 @@ connection)
 
             If String.IsNullOrWhiteSpace(companyConnectionString) Then Return Nothing
             ' Skip paths return Nothing; LastState records why.
-            If SilaBranchMode.IsBranchDatabase OrElse SilaConnectionSettings.LocalCopyActive Then
+            If SilaBranchMode.IsBranchDatabase OrElse VelratoConnectionSettings.LocalCopyActive Then
                 LastState = "not a company database"
                 Return Nothing
             End If

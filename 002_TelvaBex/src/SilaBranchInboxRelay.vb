@@ -16,7 +16,7 @@ Public NotInheritable Class SilaBranchInboxRelay
         Try
 
             If String.IsNullOrWhiteSpace(companyConnectionString) Then Return
-            If SilaBranchMode.IsBranchDatabase OrElse SilaConnectionSettings.LocalCopyActive Then Return
+            If SilaBranchMode.IsBranchDatabase OrElse VelratoConnectionSettings.LocalCopyActive Then Return
             ' Throttles starts to one per 60 seconds; _lastUtc starts at MinValue so the first
             ' tick passes.
             If (DateTime.UtcNow - _lastUtc).TotalSeconds < EverySeconds Then Return

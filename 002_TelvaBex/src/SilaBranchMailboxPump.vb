@@ -66,8 +66,8 @@ Public NotInheritable Class SilaBranchMailboxPump
 
     ' The pump state folder, under the shared base folder.
     Friend Shared Function HomeFolder() As String
-        Dim folder = Path.Combine(SilaBranchMachineStore.BaseFolder(), "Mailbox")
-        SilaBranchMachineStore.EnsureSharedFolder(folder)
+        Dim folder = Path.Combine(VelratoBranchMachineStore.BaseFolder(), "Mailbox")
+        VelratoBranchMachineStore.EnsureSharedFolder(folder)
         Return folder
     End Function
 
@@ -79,7 +79,7 @@ Public NotInheritable Class SilaBranchMailboxPump
         ' Only the server and database name go in, trimmed and lower-cased. The 16 hex
         ' characters are the first 8 bytes of the SHA-256. " SRV\SQL" and "srv\sql" share one
         ' key, and a change of login does not start a new state.
-        Return SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(raw))).Substring(0, 16)
+        Return VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(raw))).Substring(0, 16)
     End Function
 
     Private Shared Function StatePath(key As String) As String
@@ -177,7 +177,7 @@ Public NotInheritable Class SilaBranchMailboxPump
         Try
             Using connection As New SqlConnection(companyConnectionString)
                 connection.Open()
-                known = SilaBranchServerStore.TryRead(connection, Nothing) IsNot Nothing
+                known = VelratoBranchServerStore.TryRead(connection, Nothing) IsNot Nothing
             End Using
             SyncLock BranchKnown
                 BranchKnown(companyConnectionString) = known
@@ -296,7 +296,7 @@ Public NotInheritable Class SilaBranchMailboxPump
             Dim key = StateKey(companyConnectionString)
             ' The path is built without HomeFolder, which would create the folder, so a
             ' company that never used the mailbox gets nothing created here.
-            If Not File.Exists(Path.Combine(SilaBranchMachineStore.BaseFolder(), "Mailbox", key & ".json")) Then Return "none"
+            If Not File.Exists(Path.Combine(VelratoBranchMachineStore.BaseFolder(), "Mailbox", key & ".json")) Then Return "none"
             Dim state = ReadState(key)
             If String.IsNullOrEmpty(state.MailboxId) Then Return "none"
             ' Example: an empty drain pass stamped at time t makes every pass before t plus 10
@@ -314,13 +314,13 @@ Public NotInheritable Class SilaBranchMailboxPump
         ' The companyId is a stable key of the database, the mailboxId is
         ' derived from it.
         Dim companyId As String = String.Empty, company As String = String.Empty
-        If Not SilaBranchMailboxSnapshotMaker.ReadCompanyKeys(cs, companyId, company) Then
+        If Not VelratoBranchMailboxSnapshotMaker.ReadCompanyKeys(cs, companyId, company) Then
             result.Detail = "no company key"
             Return
         End If
         Dim devices As List(Of VelratoBranchMailboxDeviceRow)
         Try
-            devices = SilaBranchMailboxSnapshotMaker.ReadDevices(cs)
+            devices = VelratoBranchMailboxSnapshotMaker.ReadDevices(cs)
         Catch ex As SqlException
             result.Status = "failed"
             result.Detail = "devices read"
@@ -467,7 +467,7 @@ Public NotInheritable Class SilaBranchMailboxPump
         ' triggers registration.
         Dim ordered = devices.OrderBy(Function(d) d.DeviceKey.ToString("D"), StringComparer.Ordinal).
             Select(Function(d) d.DeviceKey.ToString("D") & "|" & d.DeviceCode.ToString(CultureInfo.InvariantCulture) & "|" & d.BranchId.ToString(CultureInfo.InvariantCulture) & "|" & d.Name & "|" & d.SignKey).ToList()
-        Return SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(String.Join(vbLf, ordered))))
+        Return VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(String.Join(vbLf, ordered))))
     End Function
 
     ' Work items from the devices, each file is downloaded, imported and then
@@ -595,7 +595,7 @@ Public NotInheritable Class SilaBranchMailboxPump
         ' hashed body runs to the end of the file.
         For i = bytes.Length - 8 - 32 To fixedEnd Step -1
             If bytes(i) = &H41 AndAlso bytes(i + 1) = &H45 AndAlso bytes(i + 2) = &H4E AndAlso bytes(i + 3) = &H44 _
-                AndAlso SilaOfflineCrypto.ReadUInt32BE(bytes, i + 4) = bytes.Length - i - 8 Then
+                AndAlso VelratoOfflineCrypto.ReadUInt32BE(bytes, i + 4) = bytes.Length - i - 8 Then
                 trailerStart = i
                 Exit For
             End If
@@ -607,7 +607,7 @@ Public NotInheritable Class SilaBranchMailboxPump
             ' 1,000 byte file whose trailer starts at 900 hashes 12 bytes plus 812 bytes.
             sha.TransformBlock(bytes, 76, 12, Nothing, 0)
             sha.TransformFinalBlock(bytes, fixedEnd, Math.Max(0, trailerStart - fixedEnd))
-            Return SilaOfflineCrypto.ToHex(sha.Hash)
+            Return VelratoOfflineCrypto.ToHex(sha.Hash)
         End Using
     End Function
 
@@ -858,7 +858,7 @@ Public NotInheritable Class SilaBranchMailboxPump
                     Dim snapDir = Path.Combine(HomeFolder(), "snapshot-" & key)
                     Directory.CreateDirectory(snapDir)
                     SweepOld(snapDir)
-                    Dim built = SilaBranchMailboxSnapshotMaker.Make(cs, snapDir, token)
+                    Dim built = VelratoBranchMailboxSnapshotMaker.Make(cs, snapDir, token)
                     If built.Status <> "ok" Then
                         result.Detail = "snapshot " & built.Status & " " & built.Detail
                         ' Only failed and no_right mark the pass failed. Other non-ok statuses
@@ -994,7 +994,7 @@ Public NotInheritable Class SilaBranchMailboxPump
         Try
             If String.IsNullOrWhiteSpace(companyConnectionString) Then Return Nothing
             ' A branch database or a local copy never pumps the mailbox.
-            If SilaBranchMode.IsBranchDatabase OrElse SilaConnectionSettings.LocalCopyActive Then
+            If SilaBranchMode.IsBranchDatabase OrElse VelratoConnectionSettings.LocalCopyActive Then
                 LastState = "not a company database"
                 Return Nothing
             End If
@@ -1016,7 +1016,7 @@ Public NotInheritable Class SilaBranchMailboxPump
     Public Shared Sub TickFromProgram(companyConnectionString As String)
         Try
             If String.IsNullOrWhiteSpace(companyConnectionString) Then Return
-            If SilaBranchMode.IsBranchDatabase OrElse SilaConnectionSettings.LocalCopyActive Then Return
+            If SilaBranchMode.IsBranchDatabase OrElse VelratoConnectionSettings.LocalCopyActive Then Return
             ' This uses the real clock, not TestClock. The time check and the stamp are
             ' separate steps, and _programBusy keeps two passes from starting at once.
             If (Date.UtcNow - _programLastUtc).TotalSeconds < EverySeconds Then Return

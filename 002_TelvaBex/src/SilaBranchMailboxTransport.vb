@@ -126,7 +126,7 @@ Public NotInheritable Class SilaBranchMailboxTransport
             branchConnectionString As String) As Long
         Try
             If Not SilaBranchMailboxSettings.Enabled(branchConnectionString) Then Return 0L
-            Dim mailRecord = ReadRecord(SilaBranchOutboxUpload.StoreFolderFor(branchConnectionString))
+            Dim mailRecord = ReadRecord(VelratoBranchOutboxUpload.StoreFolderFor(branchConnectionString))
             ' Without mailed ranges the OR list would be empty, so the method returns before
             ' building the query.
             If mailRecord.Mailed.Count = 0 Then Return 0L
@@ -160,7 +160,7 @@ Public NotInheritable Class SilaBranchMailboxTransport
         Try
             If Not SilaBranchMailboxSettings.Enabled(localConnectionString) Then Return -1
             Dim openReason As String = String.Empty
-            Using store = SilaBranchOutboxUpload.TryOpenOutboxStore(localConnectionString, openReason)
+            Using store = VelratoBranchOutboxUpload.TryOpenOutboxStore(localConnectionString, openReason)
                 If store Is Nothing OrElse Not store.IsProvisioned Then Return -1
                 Dim url As String = ServiceUrl()
                 Dim device = store.Device
@@ -231,7 +231,7 @@ Public NotInheritable Class SilaBranchMailboxTransport
         Using sha As SHA256 = SHA256.Create()
             Using stream As New FileStream(filePath, FileMode.Open, FileAccess.Read, FileShare.Read,
                     81920, FileOptions.SequentialScan)
-                Return SilaOfflineCrypto.ToHex(sha.ComputeHash(stream))
+                Return VelratoOfflineCrypto.ToHex(sha.ComputeHash(stream))
             End Using
         End Using
     End Function
@@ -411,7 +411,7 @@ Public NotInheritable Class SilaBranchMailboxTransport
         Dim result As New VelratoBranchMailboxResult
         Dim openReason As String = String.Empty
         Using store As VelratoOfflineStore =
-                SilaBranchOutboxUpload.OpenOutboxStoreForSend(localCs, session IsNot Nothing, openReason)
+                VelratoBranchOutboxUpload.OpenOutboxStoreForSend(localCs, session IsNot Nothing, openReason)
             ' Nothing is opened when the store cannot be taken, so the cashier is told to
             ' retry shortly.
             If store Is Nothing Then
@@ -578,8 +578,8 @@ Public NotInheritable Class SilaBranchMailboxTransport
             If mailRecord.InProgressFile.Length > 0 Then
                 DeleteQuietly(Path.Combine(folder, mailRecord.InProgressFile))
             End If
-            Dim export As SilaOfflineFileExportResult = SilaOfflineFileSync.Export(store, folder,
-                New SilaOfflineFileExportOptions With {.SinceSeq = first})
+            Dim export As SilaOfflineFileExportResult = VelratoOfflineFileSync.Export(store, folder,
+                New VelratoOfflineFileExportOptions With {.SinceSeq = first})
             If export.Status <> "ok" Then
                 ' The record is not saved here; RunPass saves it after the answers step.
                 mailRecord.InProgressFile = String.Empty
@@ -661,7 +661,7 @@ Public NotInheritable Class SilaBranchMailboxTransport
         If Not String.Equals(lastApplied.Status, "ok", StringComparison.Ordinal) OrElse
                 lastApplied.Held.Count = 0 Then Return 0
         If mailRecord.Mailed.Count = 0 Then Return 0
-        Dim server As VelratoBranchServerRow = SilaBranchServerStore.TryRead(localCs)
+        Dim server As VelratoBranchServerRow = VelratoBranchServerStore.TryRead(localCs)
         If server Is Nothing OrElse Not server.IsActive Then Return 0
         Dim windowStart As DateTime? = SilaBranchOutbox.ReconcileWindowStart(localCs, server)
         If Not windowStart.HasValue Then Return 0
@@ -822,15 +822,15 @@ Public NotInheritable Class SilaBranchMailboxTransport
         End If
         Dim restoreCs As String =
             If(String.IsNullOrWhiteSpace(profile.RestoreConnectionString),
-            SilaBranchRemoteCopy.MaintenanceConnection(profile), profile.RestoreConnectionString)
+            VelratoBranchRemoteCopy.MaintenanceConnection(profile), profile.RestoreConnectionString)
         ' A non-sysadmin account never restores here. The restore is handed to the service, or
         ' the outcome says why it cannot be.
-        If Not SilaBranchRemoteCopy.IsSysadmin(restoreCs) Then
-            If Not SilaBranchRemoteCopy.ServiceServes(profile) Then
+        If Not VelratoBranchRemoteCopy.IsSysadmin(restoreCs) Then
+            If Not VelratoBranchRemoteCopy.ServiceServes(profile) Then
                 outcome.Line =
                     "وصل جواب الشركة عن عملك، وتعذر تحديث بيانات الشركة على هذا الجهاز: «خدمات سيلا» لا تعمل لهذه الشركة. اطلب من فني سيلا تشغيلها ثم اضغط «مزامنة»."
                 outcome.Detail = "restore not allowed for this account; no service"
-            ElseIf SilaBranchRemoteCopy.RequestRefreshByService(profile) Then
+            ElseIf VelratoBranchRemoteCopy.RequestRefreshByService(profile) Then
                 outcome.Line =
                     "وصل جواب الشركة عن عملك، وتحديث بيانات الشركة طُلب من «خدمات سيلا» وسيتم عند إغلاق البرنامج."
                 outcome.Detail = "restore not allowed for this account; requested by the service"
@@ -894,7 +894,7 @@ Public NotInheritable Class SilaBranchMailboxTransport
             Return outcome
         End If
         Try
-            Dim held = SilaBranchServerStore.TryRead(localCs)
+            Dim held = VelratoBranchServerStore.TryRead(localCs)
             If held Is Nothing Then
                 outcome.Line = silent
                 outcome.Detail = "not a branch database"
@@ -973,7 +973,7 @@ Public NotInheritable Class SilaBranchMailboxTransport
             Dim workFolder As String
             Using admin As New SqlClient.SqlConnection(SilaBranchSeedService.MasterConnection(localDb))
                 admin.Open()
-                workFolder = SilaBranchRemoteCopy.PrepareWorkFolder(admin, profile)
+                workFolder = VelratoBranchRemoteCopy.PrepareWorkFolder(admin, profile)
             End Using
             Dim name As String = "mailbox-" & snapshotInfo.SnapshotId.ToString("N")
             snapshotFile = Path.Combine(workFolder, name & ".cipher")
@@ -1006,19 +1006,19 @@ Public NotInheritable Class SilaBranchMailboxTransport
             Dim profileNow As VelratoBranchSeedState
             Using localCn As New SqlClient.SqlConnection(localDb)
                 localCn.Open()
-                profileNow = SilaBranchServerStore.TryReadState(localCn, Nothing)
+                profileNow = VelratoBranchServerStore.TryReadState(localCn, Nothing)
             End Using
             Dim files As New List(Of String) From {backupFile}
-            Dim used = SilaBranchRemoteCopy.RefreshFromLocalFiles(New VelratoBranchRemoteCopyResult(), profile,
+            Dim used = VelratoBranchRemoteCopy.RefreshFromLocalFiles(New VelratoBranchRemoteCopyResult(), profile,
                 localDb, files, True, profileNow, True, Nothing, progress)
             If String.Equals(used.Status, "done", StringComparison.Ordinal) Then
                 SilaBranchMailboxSettings.Forget()
                 outcome.Status = "refreshed"
                 outcome.SnapshotUtc = manifest.BackupFinishedUtc
                 outcome.Line = RefreshedPrefix &
-                    If(result.Uploaded > 0, SilaBranchSync.SentWords(result.Uploaded),
+                    If(result.Uploaded > 0, VelratoBranchSync.SentWords(result.Uploaded),
                     "لا مستندات جديدة للإرسال") & "، وبيانات الشركة حتى " &
-                    SilaBranchSync.ClockText(manifest.BackupFinishedUtc) & "."
+                    VelratoBranchSync.ClockText(manifest.BackupFinishedUtc) & "."
             ElseIf String.Equals(used.Status, "waiting", StringComparison.Ordinal) Then
                 outcome.Line = Waits(used.Code)
                 outcome.Detail = "refresh waiting " & used.Code.ToString()

@@ -97,8 +97,8 @@ Partial Public NotInheritable Class SilaBranchOutbox
             If CompanyRefusesWaste(kindName, _reader, doc, CompanyVersion) Then
                 Stay(row, ReasonCompanyOlder) : Return
             End If
-            Dim hash As String = SilaOfflineCrypto.ToHex(
-                SilaOfflineCrypto.Sha256Bytes(System.Text.Encoding.UTF8.GetBytes(shapeJson)))
+            Dim hash As String = VelratoOfflineCrypto.ToHex(
+                VelratoOfflineCrypto.Sha256Bytes(System.Text.Encoding.UTF8.GetBytes(shapeJson)))
             ' The user number is clamped to 0 to Int32.MaxValue, so an out-of-range value cannot
             ' overflow CInt.
             Dim userNo As Integer =

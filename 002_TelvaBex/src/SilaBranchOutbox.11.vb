@@ -174,7 +174,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             ElseIf CompanyRefusesBody("financialtxn.entry", bodyText, CompanyVersion) Then
                 Stay(row, ReasonCompanyOlder)
             Else
-                Dim ref As String = SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(bodyText)))
+                Dim ref As String = VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(bodyText)))
                 Dim cu As Integer = CInt(Math.Max(0L, Math.Min(2147483647L, h.UserNo)))
                 SealOrReplace(row, "financialtxn.entry", build, cu, dayText, ref, h)
             End If
@@ -209,7 +209,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             ElseIf CompanyRefusesBody("stock.count.submit", bodyText, CompanyVersion) Then
                 Stay(row, ReasonCompanyOlder)
             Else
-                Dim ref As String = SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(bodyText)))
+                Dim ref As String = VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(bodyText)))
                 Dim cu As Integer = CInt(Math.Max(0L, Math.Min(2147483647L, h.UserNo)))
                 SealOrReplace(row, "stock.count.submit", build, cu, dayText, ref, h)
             End If
@@ -330,7 +330,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 Stay(row, ReasonKind)
                 Return True
             End If
-            Dim ref As String = SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(bodyText)))
+            Dim ref As String = VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(bodyText)))
             Dim cp As Integer = CInt(Math.Max(0L, Math.Min(2147483647L, h.UserNo)))
             SealOrReplace(row, "marble.dailywage", build, cp, docDay, ref, Nothing)
             Return True

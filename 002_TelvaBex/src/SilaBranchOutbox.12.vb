@@ -21,7 +21,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 ' The old side is sent as a lowercase SHA-256 hex hash, but the new side goes out
                 ' in full as base64. This must stay in the same form as ImageHashText, or every
                 ' image would look changed. An empty or missing image hashes to "".
-                Dim oldH = If(oldB Is Nothing OrElse oldB.Length = 0, "", SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(oldB)).ToLowerInvariant())
+                Dim oldH = If(oldB Is Nothing OrElse oldB.Length = 0, "", VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(oldB)).ToLowerInvariant())
                 If Not String.Equals(oldH, ImageHashText(newB), StringComparison.Ordinal) Then
                     Dim newText = If(newB Is Nothing OrElse newB.Length = 0, "", Convert.ToBase64String(newB))
                     model.Changes.Add(New VelratoBranchFieldChange("image", oldH, newText))
@@ -49,13 +49,13 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     cur.Add(uid)
                     Dim op As String() = Nothing
                     If Not oldU.TryGetValue(uid, op) Then
-                        model.Units.Add(New SilaBranchUnitChange() With {.Op = "add", _
+                        model.Units.Add(New VelratoBranchUnitChange() With {.Op = "add", _
                             .Name = Convert.ToString(row1("UnitName"), Inv), _
                             .Factor = Convert.ToString(row1("Factor"), Inv), _
                             .Price = Convert.ToString(row1("Price"), Inv)})
                     Else
                         Dim uN = New String() {"name", "factor", "price"}
-                        Dim changed As SilaBranchUnitChange = Nothing
+                        Dim changed As VelratoBranchUnitChange = Nothing
                         ' Index i must follow the op layout: 0 = name, 1 = factor, 2 = price,
                         ' matching uN.
                         For i As Integer = 0 To 2
@@ -66,7 +66,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                                 Case Else : curVal = Convert.ToString(row1("Price"), Inv)
                             End Select
                             If Not String.Equals(op(i), curVal, StringComparison.Ordinal) Then
-                                If changed Is Nothing Then changed = New SilaBranchUnitChange() With {.Op = "change", .UnitId = uid}
+                                If changed Is Nothing Then changed = New VelratoBranchUnitChange() With {.Op = "change", .UnitId = uid}
                                 changed.Changes.Add(New VelratoBranchFieldChange(uN(i), op(i), If(i = 0, CObj(Convert.ToString(row1("UnitName"), Inv)), If(i = 1, Convert.ToString(row1("Factor"), Inv), Convert.ToString(row1("Price"), Inv)))))
                             End If
                         Next
@@ -76,7 +76,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 ' Entries whose default flag is "1" are never removed, even if the row is gone.
                 For Each kv In oldU
                     ' The default unit is never dropped; only the extra units can be.
-                    If Not cur.Contains(kv.Key) AndAlso kv.Value(3) <> "1" Then model.Units.Add(New SilaBranchUnitChange() With {.Op = "remove", .UnitId = kv.Key})
+                    If Not cur.Contains(kv.Key) AndAlso kv.Value(3) <> "1" Then model.Units.Add(New VelratoBranchUnitChange() With {.Op = "remove", .UnitId = kv.Key})
                 Next
             End If
             Dim bText As String = Nothing
@@ -104,7 +104,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     Dim code = Convert.ToString(r("Code"), Inv)
                     curB.Add(code)
                     If Not oldB.ContainsKey(code) Then
-                        Dim chg As New SilaBranchBarcodeChange() With {.Op = "add", .Barcode = code}
+                        Dim chg As New VelratoBranchBarcodeChange() With {.Op = "add", .Barcode = code}
                         Dim unit = VelratoBranchOutboxReader.Lng(r("Unit"))
                         ' Unit 0 means the barcode has no unit, so neither an id nor a name is
                         ' sent. When the item has no units snapshot, seededU is Nothing and the
@@ -118,7 +118,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     End If
                 Next
                 For Each b In oldB.Keys
-                    If Not curB.Contains(b) Then model.Barcodes.Add(New SilaBranchBarcodeChange() With {.Op = "remove", .Barcode = b})
+                    If Not curB.Contains(b) Then model.Barcodes.Add(New VelratoBranchBarcodeChange() With {.Op = "remove", .Barcode = b})
                 Next
             End If
         End Sub
@@ -157,7 +157,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
 
         Private Shared Function ImageHashText(ByVal bytes As Byte()) As String
             If bytes Is Nothing OrElse bytes.Length = 0 Then Return ""
-            Return SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(bytes)).ToLowerInvariant()
+            Return VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(bytes)).ToLowerInvariant()
         End Function
 
         ''' <summary>Normalizes a live field value into the text form the

@@ -187,7 +187,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 ' delegate.
                 Dim preview As String = body("0-00", "00", FixedStamp)
                 Dim previewHash As String =
-                    SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(preview)))
+                    VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(preview)))
                 SealEdit(row, DeleteKind, body, userNum, localDate, previewHash)
                 Return
             End If
@@ -247,7 +247,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             End If
             Dim preview2 As String = body2("0-00", "00", FixedStamp)
             Dim previewHash2 As String =
-                SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(preview2)))
+                VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(preview2)))
             SealEdit(row, EditKind, body2, userNum, localDate, previewHash2)
         End Sub
 
@@ -380,7 +380,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                               userNo As Long, localDate As String)
             Dim preview As String = body("0-00", "00", FixedStamp)
             Dim previewHash As String =
-                SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(preview)))
+                VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(preview)))
             SealOrReplace(row, kindName, body,
                           CInt(Math.Max(0L, Math.Min(CLng(Integer.MaxValue), userNo))),
                           localDate, previewHash, Nothing)

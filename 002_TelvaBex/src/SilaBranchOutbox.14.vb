@@ -155,7 +155,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                                                      ' added. A document with no work order or links is
                                                      ' returned as its exact original text; otherwise it
                                                      ' is rewritten in canonical form.
-                                                     If head Is Nothing Then head = JObject.FromObject(SilaOfflineCanonicalJson.ToTree(payload))
+                                                     If head Is Nothing Then head = JObject.FromObject(VelratoOfflineCanonicalJson.ToTree(payload))
                                                      Return head
                                                  End Function
 
@@ -241,7 +241,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     End If
             End Select
 
-            Return If(head Is Nothing, payload, SilaOfflineCanonicalJson.Write(head))
+            Return If(head Is Nothing, payload, VelratoOfflineCanonicalJson.Write(head))
         End Function
 
         Private Sub NameWorkOrder(ByVal target As JObject, ByVal workOrderId As Long)
@@ -387,7 +387,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     Return
                 End If
 
-                Dim actorCode As String = SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(shell)))
+                Dim actorCode As String = VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(shell)))
                 ' UserNo is clamped into 0..Integer.MaxValue, for example -5 becomes 0 and
                 ' 3000000000 becomes 2147483647.
                 Dim actor As Integer = CInt(Math.Max(0L, Math.Min(Integer.MaxValue, head.UserNo)))

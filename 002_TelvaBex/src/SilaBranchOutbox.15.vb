@@ -63,7 +63,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             ' depends only on the document's content. Rebuilding an unchanged run gives the same
             ' hash wherever and whenever it is sealed.
             Dim unsealed As String = canonical.Invoke("0-00", "00", FixedStamp)
-            Dim hash As String = SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(unsealed)))
+            Dim hash As String = VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(unsealed)))
             ' The user number is clamped into Integer range. For example, 3000000000 becomes
             ' 2147483647 and -5 becomes 0.
             Dim userNo As Integer = CInt(Math.Max(0L, Math.Min(Integer.MaxValue, head.UserNo)))
@@ -125,7 +125,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim kind As String = If(sale, AssetSaleKind, AssetMovementKind) : Dim docDate As String = head.Saved.ToString("yyyy-MM-dd", Inv)
             Dim canonical As Func(Of String, String, Date, String) = Function(ref As String, device As String, stamp As Date) VelratoBranchOutboxReader.Finish(SilaBranchOwnedPayloads.BuildAsset(model, sale, ref, device, stamp, docDate), "V", docNo, False, 0)
             Dim unsealed As String = canonical.Invoke("0-00", "00", FixedStamp)
-            Dim hash As String = SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(unsealed))) : Dim userNo As Integer = CInt(Math.Max(0L, Math.Min(Integer.MaxValue, head.UserNo)))
+            Dim hash As String = VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(unsealed))) : Dim userNo As Integer = CInt(Math.Max(0L, Math.Min(Integer.MaxValue, head.UserNo)))
             SealOrReplace(row, kind, canonical, userNo, docDate, hash, head)
         End Sub
 

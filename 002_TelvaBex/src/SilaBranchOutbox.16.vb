@@ -26,7 +26,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     {"target_request_id", New JValue(Me.ansf)},
                     {"released_by", New JValue(CLng(Me.ansg))}}
             ' The text comes from SilaOfflineCanonicalJson.Write, not from JObject.ToString.
-            Return SilaOfflineCanonicalJson.Write(root)
+            Return VelratoOfflineCanonicalJson.Write(root)
         End Function
     End Class
 
@@ -50,7 +50,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
         End Sub
 
         Friend Function ansn(ByVal c As SqlClient.SqlConnection, ByVal t As SqlClient.SqlTransaction) As VelratoOrderPricingResult
-            Return SilaOrderPricingService.PriceOrder(c, t, ansj, ansk, ansl, ansm, Nothing)
+            Return VelratoOrderPricingService.PriceOrder(c, t, ansj, ansk, ansl, ansm, Nothing)
         End Function
     End Class
 
@@ -269,9 +269,9 @@ Public NotInheritable Class SilaBranchOutboxHost
         Dim key As String = SilaOfflineDesk.CompanyKeyFor(server, builder.InitialCatalog, StoreCompanyId)
         If Not String.Equals(server, builder.DataSource, StringComparison.Ordinal) Then
             Try
-                If Not SilaBranchMachineStore.KeyExists(key) Then
+                If Not VelratoBranchMachineStore.KeyExists(key) Then
                     Dim legacyKey As String = SilaOfflineDesk.CompanyKeyFor(builder.DataSource, builder.InitialCatalog, StoreCompanyId)
-                    If SilaBranchMachineStore.KeyExists(legacyKey) Then
+                    If VelratoBranchMachineStore.KeyExists(legacyKey) Then
                         Return legacyKey
                     End If
                 End If
@@ -363,12 +363,12 @@ Public NotInheritable Class SilaBranchOutboxHost
                 Dim storeKey As String = StoreKeyFor(connection)
                 ' No store has been provisioned for this branch yet, so there is nothing to
                 ' order. The Finally block still releases sessions and the busy flag.
-                If Not SilaBranchMachineStore.HasProvisionedStore(storeKey) Then
+                If Not VelratoBranchMachineStore.HasProvisionedStore(storeKey) Then
                     Return
                 End If
                 Dim failure As String = String.Empty
                 Dim mirrorFailures As Integer = 0
-                Using store As VelratoOfflineStore = SilaBranchMachineStore.TryOpen(storeKey, failure, True)
+                Using store As VelratoOfflineStore = VelratoBranchMachineStore.TryOpen(storeKey, failure, True)
                     If store Is Nothing Then
                         Return
                     End If
@@ -380,10 +380,10 @@ Public NotInheritable Class SilaBranchOutboxHost
                 ' Mirror health is recorded only after the store is closed. The steps below
                 ' run in this order, and an exception in any step skips the rest of them until
                 ' the next tick.
-                SilaBranchMachineStore.NoteMirrorHealth(storeKey, mirrorFailures)
+                VelratoBranchMachineStore.NoteMirrorHealth(storeKey, mirrorFailures)
                 SilaBranchReconcile.NoteMirrorTargetIfDue(connection)
-                SilaBranchOutboxUpload.AutoUploadIfDue(connection)
-                SilaBranchMigration.PassIfDue(connection)
+                VelratoBranchOutboxUpload.AutoUploadIfDue(connection)
+                VelratoBranchMigration.PassIfDue(connection)
             Catch ex As Exception
                 Trace.WriteLine("Branch outbox pass: " & ex.GetType().Name & ": " & ex.Message)
             Finally
@@ -403,7 +403,7 @@ Public NotInheritable Class SilaBranchOutboxGate
         Dim result As New VelratoBranchRefreshSafety()
         Using connection As New SqlConnection(branchConnectionString)
             connection.Open()
-            Dim server As VelratoBranchServerRow = SilaBranchServerStore.TryRead(connection, Nothing)
+            Dim server As VelratoBranchServerRow = VelratoBranchServerStore.TryRead(connection, Nothing)
             ' A database with no branch server row has nothing that could be lost, so it
             ' counts as safe.
             If server Is Nothing Then
@@ -414,7 +414,7 @@ Public NotInheritable Class SilaBranchOutboxGate
             ' A negative count means the unsettled count was not available. Branch-born
             ' documents are counted instead.
             If pending < 0L Then
-                pending = SilaBranchServerStore.CountBranchBornDocuments(connection, server)
+                pending = VelratoBranchServerStore.CountBranchBornDocuments(connection, server)
             End If
             pending += SilaBranchOutbox.CountNewCards(connection)
             result.PendingCount = pending

@@ -70,7 +70,7 @@ Partial Public Module SilaBranchOutbox
         ' Changing the prefix or the separators changes every id.
         Dim raw As String = "SILA-BRANCH-OUTBOX-V1|" & If(seedStamp, String.Empty) & "|" & family &
                             "|" & keyId.ToString(Inv) & "|" & generation.ToString(Inv)
-        Dim hex As String = SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(System.Text.Encoding.UTF8.GetBytes(raw))).ToLowerInvariant()
+        Dim hex As String = VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(System.Text.Encoding.UTF8.GetBytes(raw))).ToLowerInvariant()
         ' This takes the first 32 of the 64 hex digits of the SHA-256 and groups them 8-4-4-4-12,
         ' giving GUID shape only.
         Return hex.Substring(0, 8) & "-" & hex.Substring(8, 4) & "-" & hex.Substring(12, 4) &
@@ -90,7 +90,7 @@ Partial Public Module SilaBranchOutbox
 
         Using connection As New SqlConnection(branchConnectionString)
             connection.Open()
-            server = SilaBranchServerStore.TryRead(connection, Nothing)
+            server = VelratoBranchServerStore.TryRead(connection, Nothing)
             If server Is Nothing Then
                 result.Status = "not_branch"
                 Return result
@@ -146,7 +146,7 @@ Partial Public Module SilaBranchOutbox
         End If
         Using connection As New SqlConnection(branchConnectionString)
             connection.Open()
-            Dim server As VelratoBranchServerRow = SilaBranchServerStore.TryRead(connection, Nothing)
+            Dim server As VelratoBranchServerRow = VelratoBranchServerStore.TryRead(connection, Nothing)
             If server Is Nothing OrElse Not CaptureInstalled(connection, Nothing) Then
                 Return
             End If

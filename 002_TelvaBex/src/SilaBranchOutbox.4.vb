@@ -43,7 +43,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
         ' The same seed, family and key always give the same id. Changing the "V1" prefix text
         ' changes every id. A null seed is treated as empty.
         Dim text = "SILA-BRANCH-RELEASE-V1|" & If(seedStamp, String.Empty) & "|" & family & "|" & keyId.ToString(Inv)
-        Dim hex = SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(text))).ToLowerInvariant()
+        Dim hex = VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(text))).ToLowerInvariant()
         ' Takes the first 32 hex characters (16 of the 32 hash bytes) in the 8-4-4-4-12 GUID
         ' layout.
         Return hex.Substring(0, 8) & "-" & hex.Substring(8, 4) & "-" & hex.Substring(12, 4) & "-" & hex.Substring(16, 4) & "-" & hex.Substring(20, 12)
@@ -55,7 +55,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
         Using conn As New SqlConnection(branchConnectionString)
             conn.Open()
             If Not CaptureInstalled(conn, Nothing) Then Return "not_held"
-            Dim identity As VelratoBranchServerRow = SilaBranchServerStore.TryRead(conn, Nothing)
+            Dim identity As VelratoBranchServerRow = VelratoBranchServerStore.TryRead(conn, Nothing)
             If identity Is Nothing Then Return "not_held"
             Dim dt As DataTable = Nothing
             Using cmd As New SqlCommand("SELECT TOP(1) ISNULL(o.Seq,0) Seq, ISNULL(o.Ref,'') Ref, ISNULL(o.RequestId, CAST(CAST(0 AS binary(16)) AS uniqueidentifier)) RequestId, " &

@@ -324,7 +324,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
         Else
             offline("shift_id") = shiftId
         End If
-        Return SilaOfflineCanonicalJson.Write(root)
+        Return VelratoOfflineCanonicalJson.Write(root)
     End Function
 
 End Class

@@ -173,7 +173,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             lines.Add(New JObject(New JProperty("line", "h" & entry.Key.ToString(Inv)),
                                   New JProperty("price", Decimal.Round(entry.Value, 6).ToString("0.######", Inv))))
         Next
-        Dim rawValue As String = SilaOfflineCanonicalJson.Write(
+        Dim rawValue As String = VelratoOfflineCanonicalJson.Write(
             New JObject(New JProperty("lines", lines), New JProperty("user", actor),
                         New JProperty("date", DateTime.Now.ToString("yyyy-MM-dd", Inv))))
         ExecIn(connection, transaction,

@@ -89,7 +89,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
 
     Private Shared Sub InstallOwnedCapture(connection As SqlConnection, transaction As SqlTransaction, seedStamp As String)
         ' The 40 matches the VarChar(40) size of @s below.
-        Dim stamp As String = SilaBranchServerStore.Cut((If(seedStamp, String.Empty)).Trim(), 40)
+        Dim stamp As String = VelratoBranchServerStore.Cut((If(seedStamp, String.Empty)).Trim(), 40)
         For Each spec As OwnedSpec In OwnedSpecs
             Dim cols As New List(Of String)()
             Using cmd As New SqlCommand("SELECT name FROM sys.columns WHERE object_id = OBJECT_ID(N'dbo." & spec.Table & "', N'U')", connection, transaction)

@@ -145,7 +145,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                      "DECLARE @r int; EXEC @r = sys.sp_getapplock @Resource = N'Sila.BranchOutbox', " &
                      "@LockMode = N'Exclusive', @LockOwner = N'Transaction', @LockTimeout = 15000; " &
                      "IF @r < 0 THROW 51000, N'busy', 1;")
-                Dim identity As VelratoBranchServerRow = SilaBranchServerStore.TryRead(connection, transaction)
+                Dim identity As VelratoBranchServerRow = VelratoBranchServerStore.TryRead(connection, transaction)
                 ' Without a branch identity nothing is installed and False is returned.
                 If identity Is Nothing Then transaction.Rollback() : Return False
                 ' The fast path needs both the version tag and enough enabled capture triggers. A
@@ -292,7 +292,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     ' missing one becomes empty. An empty @cv skips the '#'/1 row. When it is
                     ' written, the row starts at ChangeNo 1, so RenewReaderJudgement still runs
                     ' once right after.
-                    command.Parameters.Add("@cv", SqlDbType.VarChar, 40).Value = CType(SilaBranchServerStore.Cut(If(identity.ProgramVersion, String.Empty).Trim(), 40), Object)
+                    command.Parameters.Add("@cv", SqlDbType.VarChar, 40).Value = CType(VelratoBranchServerStore.Cut(If(identity.ProgramVersion, String.Empty).Trim(), 40), Object)
                     command.Parameters.Add("@f", SqlDbType.BigInt).Value = CType(identity.FatoraWatermark, Object)
                     command.Parameters.Add("@e", SqlDbType.BigInt).Value = CType(identity.EsalWatermark, Object)
                     command.Parameters.Add("@q", SqlDbType.BigInt).Value = CType(identity.QaidWatermark, Object)

@@ -229,7 +229,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             root = JObject.Load(reader)
         End Using
         root("slabs") = slabs
-        Return SilaOfflineCanonicalJson.Write(root)
+        Return VelratoOfflineCanonicalJson.Write(root)
     End Function
 
     ''' <summary>
@@ -334,7 +334,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
     ''' </summary>
     Friend Shared Function CompanyBelowMinimum(companyVersion As String) As Boolean
         If String.IsNullOrWhiteSpace(companyVersion) Then Return False
-        Return SilaBranchServerStore.CompareVersions(companyVersion.Trim(), MinimumCompanyVersion) < 0
+        Return VelratoBranchServerStore.CompareVersions(companyVersion.Trim(), MinimumCompanyVersion) < 0
     End Function
 
     ''' <summary>
@@ -344,13 +344,13 @@ Partial Public NotInheritable Class SilaBranchOutbox
     Friend Shared Function CompanyRefusesKind(kindName As String, companyVersion As String) As Boolean
         Dim since As String = Nothing
         If String.IsNullOrEmpty(kindName) OrElse String.IsNullOrWhiteSpace(companyVersion) OrElse Not KindSince.TryGetValue(kindName, since) Then Return False
-        Return SilaBranchServerStore.CompareVersions(companyVersion, since) < 0
+        Return VelratoBranchServerStore.CompareVersions(companyVersion, since) < 0
     End Function
 
     Friend Shared Sub NoteCompanyVersion(branchConnectionString As String, companyVersion As String)
         ' The version is cut to 40 characters to fit the varchar(40) parameter and the Reason
         ' column it is stored in.
-        Dim version = SilaBranchServerStore.Cut((If(companyVersion, String.Empty)).Trim(), 40)
+        Dim version = VelratoBranchServerStore.Cut((If(companyVersion, String.Empty)).Trim(), 40)
         If version.Length = 0 Then Return
         Try
             Using connection As New SqlClient.SqlConnection(branchConnectionString)

@@ -101,7 +101,7 @@ Public NotInheritable Class SilaBranchOwnedPayloads
         payload("components") = components
         payload("journal") = JournalLines(model.Journal)
         payload("offline") = Offline(ref, device, stamp, localDate)
-        Return SilaOfflineCanonicalJson.Write(payload)
+        Return VelratoOfflineCanonicalJson.Write(payload)
     End Function
 
     ' The branch's entry as canonical journal lines (account_id / cost_center_id /
@@ -167,7 +167,7 @@ Public NotInheritable Class SilaBranchOwnedPayloads
             payload("is_posted") = model.IsPosted
         End If
         payload("offline") = Offline(ref, device, stamp, localDate)
-        Return SilaOfflineCanonicalJson.Write(payload)
+        Return VelratoOfflineCanonicalJson.Write(payload)
     End Function
 
 End Class

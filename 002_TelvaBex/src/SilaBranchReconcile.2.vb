@@ -105,7 +105,7 @@ Public NotInheritable Class SilaBranchReconcile
         Dim watch As Stopwatch = Stopwatch.StartNew()
         Dim result As New SilaBranchReconcileResult() With {.CheckedUtc = DateTime.UtcNow}
         Try
-            Dim contract As VelratoBranchServerRow = SilaBranchServerStore.TryRead(branchConnectionString)
+            Dim contract As VelratoBranchServerRow = VelratoBranchServerStore.TryRead(branchConnectionString)
             If contract Is Nothing OrElse Not contract.IsActive Then result.Status = "not_branch" : Return result
 
             Dim fromUtc As DateTime? = SilaBranchOutbox.ReconcileWindowStart(branchConnectionString, contract)
@@ -425,7 +425,7 @@ Public NotInheritable Class SilaBranchReconcile
                 ' BranchID is clamped to Int32.MaxValue. The registry is skipped when no company
                 ' connection string is given, and registry failures never undo the local note
                 ' written above.
-                SilaBranchLocalCopyRegistry.NoteReconcile(companyConnectionString, CInt(Math.Min(2147483647L, contract.BranchID)), _
+                VelratoBranchLocalCopyRegistry.NoteReconcile(companyConnectionString, CInt(Math.Min(2147483647L, contract.BranchID)), _
                     result.CheckedUtc, result.Differences, _
                     ribbonText & If(ribbonTip.Length > 0, vbLf & ribbonTip, String.Empty))
             End If
@@ -440,7 +440,7 @@ Public NotInheritable Class SilaBranchReconcile
         ' Keys are cut to 16 characters, so keys sharing those characters share one note file. A
         ' Nothing key gives "reconcile-state-.txt".
         If id.Length > 16 Then id = id.Substring(0, 16)
-        Return IO.Path.Combine(SilaBranchMachineStore.NoteFolder(), "reconcile-state-" & id & ".txt")
+        Return IO.Path.Combine(VelratoBranchMachineStore.NoteFolder(), "reconcile-state-" & id & ".txt")
     End Function
 
     Private Shared Sub WriteNote(ByVal storeKey As String, ByVal whenUtc As DateTime, _
@@ -448,7 +448,7 @@ Public NotInheritable Class SilaBranchReconcile
         Try
             Dim path As String
             path = NotePath(storeKey)
-            SilaBranchMachineStore.EnsureSharedFolder(IO.Path.GetDirectoryName(path))
+            VelratoBranchMachineStore.EnsureSharedFolder(IO.Path.GetDirectoryName(path))
             ' The first line is "time|differences|text" and the tip follows on the next line.
             ' Pipes are replaced in text and line feeds in tip so ReadNote's split recovers the
             ' fields.
@@ -502,8 +502,8 @@ Public NotInheritable Class SilaBranchReconcile
             Using mirror As New SqlConnection(branchConnectionString)
                 mirror.Open()
                 Dim state As VelratoBranchSeedState
-                state = SilaBranchServerStore.TryReadState(mirror, Nothing)
-                If state IsNot Nothing Then SilaBranchMachineStore.NoteSecondDisk(state.SecondBackupPath)
+                state = VelratoBranchServerStore.TryReadState(mirror, Nothing)
+                If state IsNot Nothing Then VelratoBranchMachineStore.NoteSecondDisk(state.SecondBackupPath)
             End Using
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             Trace.WriteLine("Branch mirror target: " & ex.GetType().Name)

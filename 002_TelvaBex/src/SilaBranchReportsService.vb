@@ -84,7 +84,7 @@ Public NotInheritable Class SilaBranchReportsService
                                    "ISNULL(TreeID_MandobMasrof,0) AS Commission,ISNULL(TreeID_AlKhasmAlMasmoh,0) AS Discount FROM dbo.TblTreeStatic", mainId, Nothing, Nothing)
             ' Expenses stay 0 for every branch when no expense root is configured.
             If treeStatic.Rows.Count > 0 AndAlso ToLong(treeStatic.Rows(0)("ExpenseRoot")) > 0 Then
-                Dim expenseExclusion = SilaInvoiceProfitCalculationService.BuildPeriodExpenseExclusion(
+                Dim expenseExclusion = VelratoInvoiceProfitCalculationService.BuildPeriodExpenseExclusion(
                     "q", ToLong(treeStatic.Rows(0)("Commission")), ToLong(treeStatic.Rows(0)("Discount")))
                 ' The recursive CTE collects the expense root and all its descendants. More than
                 ' 200 levels of nesting makes the query fail. The value is debit minus credit.

@@ -32,7 +32,7 @@ Public NotInheritable Class SilaBranchReset
     Public Shared Function TombstonePath(companyDatabase As String) As String
         ' Names that differ only in characters that are invalid in file names, or in surrounding
         ' spaces, share one tombstone. Example: "A:B" and "A?B" both map to "reset-A_B.tombstone".
-        Return IO.Path.Combine(SilaBranchProfileStore.Root, "reset-" & SafeFileName(companyDatabase) & ".tombstone")
+        Return IO.Path.Combine(VelratoBranchProfileStore.Root, "reset-" & SafeFileName(companyDatabase) & ".tombstone")
     End Function
 
     ''' <summary>File-name form of a database name.</summary>
@@ -48,7 +48,7 @@ Public NotInheritable Class SilaBranchReset
     ''' <summary>Writes the tombstone that stops seed adoption.</summary>
     Public Shared Sub WriteTombstone(companyDatabase As String, role As String)
         Dim path = TombstonePath(companyDatabase)
-        SilaBranchMachineStore.EnsureSharedFolder(IO.Path.GetDirectoryName(path))
+        VelratoBranchMachineStore.EnsureSharedFolder(IO.Path.GetDirectoryName(path))
         ' The file is overwritten on each call, in UTF-8 without BOM with LF line ends, one
         ' key=value per line. TombstoneUtc reads it back by the "utc=" prefix.
         IO.File.WriteAllText(path, "utc=" & DateTime.UtcNow.ToString("o", Globalization.CultureInfo.InvariantCulture) &
@@ -122,11 +122,11 @@ Public NotInheritable Class SilaBranchReset
     End Function
 
     Private Shared Function Q(name As String) As String
-        Return SilaBranchServerStore.Quote(name)
+        Return VelratoBranchServerStore.Quote(name)
     End Function
 
     Private Shared Function Lit(value As String) As String
-        Return SilaBranchServerStore.Literal(value)
+        Return VelratoBranchServerStore.Literal(value)
     End Function
 
     ''' <summary>
@@ -175,7 +175,7 @@ Public NotInheritable Class SilaBranchReset
         Try
             ' A profile that fails to load is treated as absent; server, database and branch then
             ' come from the options alone.
-            ctx.Profile = SilaBranchProfileStore.TryLoad(ctx.Database)
+            ctx.Profile = VelratoBranchProfileStore.TryLoad(ctx.Database)
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             ctx.Profile = Nothing
         End Try
@@ -273,7 +273,7 @@ Public NotInheritable Class SilaBranchReset
                 .TrustServerCertificate = True,
                 .ApplicationName = "TelvaBex"
             }
-            If SilaBranchRemoteCopy.IsSysadmin(builder.ConnectionString) Then ctx.AdminCs = builder.ConnectionString
+            If VelratoBranchRemoteCopy.IsSysadmin(builder.ConnectionString) Then ctx.AdminCs = builder.ConnectionString
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             ' Any failure leaves AdminCs empty.
             ctx.AdminCs = String.Empty
@@ -305,8 +305,8 @@ Public NotInheritable Class SilaBranchReset
             Next
         Next
         For Each key In keys
-            Dim folder = IO.Path.Combine(IO.Path.GetFullPath(SilaBranchMachineStore.Root()), key)
-            Dim legacyFolder = IO.Path.Combine(SilaBranchMachineStore.LegacyRoot(), key)
+            Dim folder = IO.Path.Combine(IO.Path.GetFullPath(VelratoBranchMachineStore.Root()), key)
+            Dim legacyFolder = IO.Path.Combine(VelratoBranchMachineStore.LegacyRoot(), key)
             ' Each key is looked for under both the current and the legacy root, each also with
             ' the ".moved-to-machine" suffix.
             For Each candidate In {folder, legacyFolder, folder & ".moved-to-machine", legacyFolder & ".moved-to-machine"}
@@ -317,7 +317,7 @@ Public NotInheritable Class SilaBranchReset
             ctx.Tags.Add(If(key.Length > 16, key.Substring(0, 16), key))
             Try
                 ' An error while listing mirrors only drops the mirrors for that key.
-                For Each mirror In SilaBranchMachineStore.MirrorFolders(key)
+                For Each mirror In VelratoBranchMachineStore.MirrorFolders(key)
                     If IO.Directory.Exists(mirror) AndAlso Not ctx.MirrorFolders.Contains(mirror) Then ctx.MirrorFolders.Add(mirror)
                 Next
             Catch ex As IO.IOException
@@ -337,25 +337,25 @@ Public NotInheritable Class SilaBranchReset
     Private Shared Sub AddMachineFiles(ctx As Context)
         Dim dbName = ctx.Database
         If ctx.Profile IsNot Nothing Then
-            AddStep(ctx, "profile", "ملف النسخة المحلية لهذا الجهاز", SilaBranchProfileStore.FilePath & " (" & dbName & ")",
+            AddStep(ctx, "profile", "ملف النسخة المحلية لهذا الجهاز", VelratoBranchProfileStore.FilePath & " (" & dbName & ")",
                 Function()
-                    SilaBranchProfileStore.Remove(dbName)
+                    VelratoBranchProfileStore.Remove(dbName)
                     ' The cache is reset before reloading, so the result reflects the file rather
                     ' than a cached copy.
-                    SilaBranchProfileStore.ResetCache()
-                    Return If(SilaBranchProfileStore.TryLoad(dbName) IsNot Nothing, "ملف الجهاز ما زال فيه تسجيل هذه الشركة.", String.Empty)
+                    VelratoBranchProfileStore.ResetCache()
+                    Return If(VelratoBranchProfileStore.TryLoad(dbName) IsNot Nothing, "ملف الجهاز ما زال فيه تسجيل هذه الشركة.", String.Empty)
                 End Function)
         End If
-        If SilaBranchCloudDevice.TryLoad(dbName) IsNot Nothing Then
+        If VelratoBranchCloudDevice.TryLoad(dbName) IsNot Nothing Then
             Dim skipCloud = ctx.Options.SkipCloud
-            AddStep(ctx, "cloud", "تسجيل هذا الجهاز في السحابة", SilaBranchCloudDevice.FilePath & " (" & dbName & ")",
+            AddStep(ctx, "cloud", "تسجيل هذا الجهاز في السحابة", VelratoBranchCloudDevice.FilePath & " (" & dbName & ")",
                 Function()
                     ' Cloud cleanup is best effort; the local removal
                     ' happens either way. Skipped when SkipCloud is set.
                     Dim cloudNote As String = String.Empty
                     If Not skipCloud Then
                         Try
-                            If Not SilaBranchRemoteCopy.RemoveCloudDevice(dbName) Then
+                            If Not VelratoBranchRemoteCopy.RemoveCloudDevice(dbName) Then
                                 cloudNote = "لم تؤكد السحابة إلغاء تسجيل الجهاز؛ أُزيل من هذا الجهاز وحده."
                             End If
                         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
@@ -363,16 +363,16 @@ Public NotInheritable Class SilaBranchReset
                         End Try
                     End If
                     ' Local removal happens even when the cloud refused or threw.
-                    SilaBranchCloudDevice.Remove(dbName)
-                    Return If(SilaBranchCloudDevice.TryLoad(dbName) IsNot Nothing, "ملف السحابة ما زال فيه تسجيل هذه الشركة.", cloudNote)
+                    VelratoBranchCloudDevice.Remove(dbName)
+                    Return If(VelratoBranchCloudDevice.TryLoad(dbName) IsNot Nothing, "ملف السحابة ما زال فيه تسجيل هذه الشركة.", cloudNote)
                 End Function)
         End If
-        AddSoftFile(ctx, "service", "حالة «خدمات سيلا» لهذه الشركة", SilaServicePaths.CompanyStatusFile(dbName))
-        Dim companyKey = SilaServicePaths.CompanyKey(dbName)
+        AddSoftFile(ctx, "service", "حالة «خدمات سيلا» لهذه الشركة", VelratoServicePaths.CompanyStatusFile(dbName))
+        Dim companyKey = VelratoServicePaths.CompanyKey(dbName)
         Try
-            If IO.Directory.Exists(SilaServicePaths.LogFolder) Then
+            If IO.Directory.Exists(VelratoServicePaths.LogFolder) Then
                 ' The trailing wildcard takes every file whose name starts with this prefix.
-                For Each file In IO.Directory.GetFiles(SilaServicePaths.LogFolder, "company-" & companyKey & "*")
+                For Each file In IO.Directory.GetFiles(VelratoServicePaths.LogFolder, "company-" & companyKey & "*")
                     AddSoftFile(ctx, "service", "سجل «خدمات سيلا» لهذه الشركة", file)
                 Next
             End If
@@ -388,7 +388,7 @@ Public NotInheritable Class SilaBranchReset
             AddFolder(ctx, "mirror", "النسخة الثانية لمخزن الفرع", mirror)
         Next
 
-        Dim note = SilaBranchMachineStore.NoteFolder()
+        Dim note = VelratoBranchMachineStore.NoteFolder()
         For Each tag In ctx.Tags.Distinct()
             For Each name In {"outbox-fullcheck-" & tag & ".txt", "outbox-verified-" & tag & ".txt", "outbox-restored-" & tag & ".note", "outbox-mirror-warn-" & tag & ".txt", "outbox-mirror-gap-" & tag & ".txt"}
                 AddFile(ctx, "note", "ملاحظة المخزن", IO.Path.Combine(note, name))
@@ -402,12 +402,12 @@ Public NotInheritable Class SilaBranchReset
         If Not String.IsNullOrWhiteSpace(ctx.CopyDatabase) Then
             ' Both names are lower-cased before hashing, so the flag is found whatever case the
             ' names were given in.
-            Dim flag = IO.Path.Combine(SilaBranchMachineStore.Root(), "refresh-now-" & Sha256Base64Key(dbName.ToLowerInvariant() & "|" & ctx.CopyDatabase.ToLowerInvariant()) & ".flag")
+            Dim flag = IO.Path.Combine(VelratoBranchMachineStore.Root(), "refresh-now-" & Sha256Base64Key(dbName.ToLowerInvariant() & "|" & ctx.CopyDatabase.ToLowerInvariant()) & ".flag")
             AddFile(ctx, "flag", "طلب «حدّث الآن»", flag)
         End If
 
         If ctx.BranchId > 0 Then
-            Dim pullBase = If(String.IsNullOrWhiteSpace(SilaBranchRemoteCopy.WorkFolderOverride), IO.Path.Combine(SilaBranchMachineStore.BaseFolder(), "Pull"), SilaBranchRemoteCopy.WorkFolderOverride)
+            Dim pullBase = If(String.IsNullOrWhiteSpace(VelratoBranchRemoteCopy.WorkFolderOverride), IO.Path.Combine(VelratoBranchMachineStore.BaseFolder(), "Pull"), VelratoBranchRemoteCopy.WorkFolderOverride)
             ' One work folder is tried per possible runner: this user, SYSTEM, the machine
             ' account, and a name for every profile folder. Only existing folders become steps.
             For Each worker In PullUsers()
@@ -418,9 +418,9 @@ Public NotInheritable Class SilaBranchReset
             Next
         End If
 
-        Dim key = SilaBranchLicence.FolderKey(dbName)
-        AddFolder(ctx, "licence", "إذن الترخيص للعمل دون اتصال", IO.Path.Combine(SilaBranchLicence.DefaultRoot(), key))
-        AddFolder(ctx, "licence", "إذن الترخيص القديم (لمستخدم ويندوز)", IO.Path.Combine(SilaBranchLicence.LegacyRoot(), key))
+        Dim key = VelratoBranchLicence.FolderKey(dbName)
+        AddFolder(ctx, "licence", "إذن الترخيص للعمل دون اتصال", IO.Path.Combine(VelratoBranchLicence.DefaultRoot(), key))
+        AddFolder(ctx, "licence", "إذن الترخيص القديم (لمستخدم ويندوز)", IO.Path.Combine(VelratoBranchLicence.LegacyRoot(), key))
         Try
             ' Only this account's local application data is searched.
             Dim stagingRoot = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "TelvaBex", "BranchSeedStaging")
@@ -442,7 +442,7 @@ Public NotInheritable Class SilaBranchReset
 
     Private Shared Function OtherStoresRemain(ctx As Context) As Boolean
         Try
-            Dim root = SilaBranchMachineStore.Root()
+            Dim root = VelratoBranchMachineStore.Root()
             If Not IO.Directory.Exists(root) Then Return False
             For Each folder In IO.Directory.GetDirectories(root)
                 ' Paths are compared in full form and case-insensitively, so another spelling of a
@@ -641,7 +641,7 @@ Public NotInheritable Class SilaBranchReset
         Try
             Using c As New Data.SqlClient.SqlConnection(SilaBranchSeedService.DatabaseConnection(ctx.AdminCs, copyDb))
                 c.Open()
-                Dim state = SilaBranchServerStore.TryReadState(c, Nothing)
+                Dim state = VelratoBranchServerStore.TryReadState(c, Nothing)
                 If state IsNot Nothing Then
                     If Not String.IsNullOrWhiteSpace(state.RollbackBackupPath) Then ctx.RollbackPaths.Add(state.RollbackBackupPath)
                     If Not String.IsNullOrWhiteSpace(state.LoginName) Then ctx.LoginName = state.LoginName
@@ -836,7 +836,7 @@ Public NotInheritable Class SilaBranchReset
             Dim master = SilaBranchSeedService.MasterConnection(cs)
             ' Listing needs sysadmin on the company instance; without it none of these backups are
             ' offered.
-            If Not SilaBranchRemoteCopy.IsSysadmin(master) Then Return
+            If Not VelratoBranchRemoteCopy.IsSysadmin(master) Then Return
             Using m As New Data.SqlClient.SqlConnection(master)
                 m.Open()
                 Dim folder = InstanceBackupFolder(m)
@@ -995,7 +995,7 @@ Public NotInheritable Class SilaBranchReset
                         cmd.Parameters.Add("@l", SqlDbType.NVarChar, 128).Value = login
                         ' A fresh random password means the old secret no longer works, even if
                         ' the login is enabled again.
-                        cmd.Parameters.Add("@p", SqlDbType.NVarChar, 128).Value = SilaBranchServerMachine.NewPassword(24)
+                        cmd.Parameters.Add("@p", SqlDbType.NVarChar, 128).Value = VelratoBranchServerMachine.NewPassword(24)
                         cmd.ExecuteNonQuery()
                     End Using
                 End Using
@@ -1143,7 +1143,7 @@ Public NotInheritable Class SilaBranchReset
             Dim machineFolder = IO.Path.Combine(ctx.BackupFolder, "machine")
             ' Whole files are copied, including other companies' entries, because removal edits
             ' these files per company.
-            For Each file In {SilaBranchProfileStore.FilePath, SilaBranchCloudDevice.FilePath}
+            For Each file In {VelratoBranchProfileStore.FilePath, VelratoBranchCloudDevice.FilePath}
                 If IO.File.Exists(file) Then
                     IO.Directory.CreateDirectory(machineFolder)
                     IO.File.Copy(file, IO.Path.Combine(machineFolder, IO.Path.GetFileName(file)), True)

@@ -158,11 +158,11 @@ Public NotInheritable Class SilaBranchSeedService
     ' ---------- SQL helpers ----------
 
     Private Shared Function Q(ByVal name As String) As String
-        Return SilaBranchServerStore.Quote(name)
+        Return VelratoBranchServerStore.Quote(name)
     End Function
 
     Private Shared Function Lit(ByVal value As String) As String
-        Return SilaBranchServerStore.Literal(value)
+        Return VelratoBranchServerStore.Literal(value)
     End Function
 
     ''' <summary>
@@ -595,7 +595,7 @@ Public NotInheritable Class SilaBranchSeedService
             verdict = New VelratoBranchRefreshSafety()
             Using connection = New SqlConnection(branchConnectionString)
                 connection.Open()
-                Dim row = SilaBranchServerStore.TryRead(connection, Nothing)
+                Dim row = VelratoBranchServerStore.TryRead(connection, Nothing)
                 ' A database without a branch row is unsafe and is answered with NotBranchText,
                 ' not with a pending sentence.
                 If row Is Nothing Then
@@ -603,7 +603,7 @@ Public NotInheritable Class SilaBranchSeedService
                     verdict.Sentence = NotBranchText
                     Return verdict
                 End If
-                verdict.PendingCount = SilaBranchServerStore.CountBranchBornDocuments(connection, row)
+                verdict.PendingCount = VelratoBranchServerStore.CountBranchBornDocuments(connection, row)
                 verdict.Safe = (verdict.PendingCount = 0)
             End Using
         End If
@@ -764,7 +764,7 @@ Public NotInheritable Class SilaBranchSeedService
                     ' A new random password is set first, so the one the branch holds no longer
                     ' works even if the login is enabled again. The stored row is updated to
                     ' match.
-                    Dim secret = SilaBranchServerMachine.NewPassword(24)
+                    Dim secret = VelratoBranchServerMachine.NewPassword(24)
                     Exec(m, "ALTER LOGIN " & Q(loginName) & " WITH PASSWORD=" & Lit(secret) & _
                         ",CHECK_POLICY=OFF; ALTER LOGIN " & Q(loginName) & " DISABLE;")
                     Using d = New SqlConnection(DatabaseConnection(companyConnectionString, database))
@@ -787,7 +787,7 @@ Public NotInheritable Class SilaBranchSeedService
     Public Shared Function ReadCompanyLink(ByVal branchConnectionString As String) As VelratoBranchSeedLink
         Using connection = New SqlConnection(branchConnectionString)
             connection.Open()
-            Return SilaBranchServerStore.TryReadLink(connection)
+            Return VelratoBranchServerStore.TryReadLink(connection)
         End Using
     End Function
 
@@ -1109,7 +1109,7 @@ Public NotInheritable Class SilaBranchSeedService
                     Try
                         Using db = New SqlConnection(DatabaseConnection(o.ServerConnectionString, target))
                             db.Open()
-                            alreadyBranch = SilaBranchServerStore.TryRead(db, Nothing)
+                            alreadyBranch = VelratoBranchServerStore.TryRead(db, Nothing)
                         End Using
                     Catch sqlFailure As SqlException
                     End Try
@@ -1138,7 +1138,7 @@ Public NotInheritable Class SilaBranchSeedService
                 ' Set before the restore, so a restore that fails partway still has its half-made
                 ' database dropped in the catch block.
                 databaseCreated = True
-                RunRestore(m, info, target, o.BackupPath, SilaBranchServerStore.BuildPlaceholderSql(Nothing), False, o.ExtraBackupPaths)
+                RunRestore(m, info, target, o.BackupPath, VelratoBranchServerStore.BuildPlaceholderSql(Nothing), False, o.ExtraBackupPaths)
                 Dim restoreSeconds = restoreWatch.Elapsed.TotalSeconds
 
                 Dim result = FinishBranchDatabase(m, o, target, info, Nothing, Nothing, String.Empty)
@@ -1223,7 +1223,7 @@ Public NotInheritable Class SilaBranchSeedService
             Dim companySchema = DatabaseVersion(db)
             ' An empty program version skips the schema check.
             If Not String.IsNullOrWhiteSpace(o.ProgramVersion) AndAlso _
-                    SilaBranchServerStore.CompareVersions(companySchema, o.ProgramVersion) > 0 Then
+                    VelratoBranchServerStore.CompareVersions(companySchema, o.ProgramVersion) > 0 Then
                 Return Refusal(SilaBranchSeedCode.SchemaNewer, SchemaNewerText, _
                     "company=" & companySchema & " program=" & o.ProgramVersion)
             End If
@@ -1244,10 +1244,10 @@ Public NotInheritable Class SilaBranchSeedService
             ' and CHECKDB have passed.
             Dim row = New VelratoBranchServerRow() With {.BranchID = ticket.BranchID, .BranchName = ticket.BranchName, _
                 .CompanyBusinessId = BusinessText(ticket), .SeedBackupFinishedUtc = finished, _
-                .State = "refreshing", .ProgramVersion = SilaBranchServerStore.Cut(companySchema, 40)}
+                .State = "refreshing", .ProgramVersion = VelratoBranchServerStore.Cut(companySchema, 40)}
             Dim state = New VelratoBranchSeedState() With {.SeedId = ticket.SeedId, _
-                .SeedBackupFile = SilaBranchServerStore.Cut(IO.Path.GetFileName(o.BackupPath), 400), _
-                .RollbackBackupPath = If(rollbackPath, String.Empty), .SeedProgramVersion = SilaBranchServerStore.Cut(o.ProgramVersion, 40), _
+                .SeedBackupFile = VelratoBranchServerStore.Cut(IO.Path.GetFileName(o.BackupPath), 400), _
+                .RollbackBackupPath = If(rollbackPath, String.Empty), .SeedProgramVersion = VelratoBranchServerStore.Cut(o.ProgramVersion, 40), _
                 .RegistryDatabase = If(o.RegistryDatabase, String.Empty), _
                 .LoginName = If(String.IsNullOrWhiteSpace(o.LoginName), If(previousState Is Nothing, String.Empty, previousState.LoginName), o.LoginName.Trim()), _
                 .SecondBackupPath = If(String.IsNullOrWhiteSpace(o.SecondBackupPath) AndAlso previousState IsNot Nothing, previousState.SecondBackupPath, (If(o.SecondBackupPath, String.Empty)).Trim())}
@@ -1256,7 +1256,7 @@ Public NotInheritable Class SilaBranchSeedService
             ' The branch row, seed state, link columns and offline numbers commit together or not
             ' at all.
             Using transaction = db.BeginTransaction()
-                Dim watermarks = SilaBranchServerStore.ReadWatermarks(db, transaction)
+                Dim watermarks = VelratoBranchServerStore.ReadWatermarks(db, transaction)
                 row.FatoraWatermark = watermarks.Fatora : row.EsalWatermark = watermarks.Esal
                 row.QaidWatermark = watermarks.Qaid : row.FinancialTxnWatermark = watermarks.FinancialTxn
                 ' Both tables keep exactly one row (CHECK Id=1), replaced on every seed and
@@ -1280,7 +1280,7 @@ Public NotInheritable Class SilaBranchSeedService
                             "EXEC sys.sp_executesql N'UPDATE dbo.TblProgSetting SET BackupPath=NULLIF(@p,N'''') WHERE ISNULL(ProgGroupNo,0)=0;',N'@p nvarchar(400)',@p=@second;", db, transaction)
                     machine.CommandTimeout = 300
                     machine.Parameters.Add("@b", Data.SqlDbType.BigInt).Value = row.BranchID
-                    machine.Parameters.Add("@bn", Data.SqlDbType.NVarChar, 200).Value = SilaBranchServerStore.Cut(row.BranchName, 200)
+                    machine.Parameters.Add("@bn", Data.SqlDbType.NVarChar, 200).Value = VelratoBranchServerStore.Cut(row.BranchName, 200)
                     machine.Parameters.Add("@biz", Data.SqlDbType.NVarChar, 100).Value = row.CompanyBusinessId
                     machine.Parameters.Add("@fin", Data.SqlDbType.DateTime2).Value = row.SeedBackupFinishedUtc
                     ' No previous row means a seed: SeededUtc becomes now and LastRefreshUtc stays
@@ -1387,8 +1387,8 @@ Public NotInheritable Class SilaBranchSeedService
                 result.Timings.Add("checkdb=" & checkWatch.Elapsed.TotalSeconds.ToString("0.00", System.Globalization.CultureInfo.InvariantCulture))
             End If
             ' "active" is set before the database opens to all users below.
-            SilaBranchServerStore.SetState(db, "active")
-            result.Row = SilaBranchServerStore.TryRead(db, Nothing)
+            VelratoBranchServerStore.SetState(db, "active")
+            result.Row = VelratoBranchServerStore.TryRead(db, Nothing)
         End Using
         ' Until here the database stays RESTRICTED_USER from the restore, so ordinary users cannot
         ' reach it half-prepared. FindBranchDatabase only lists MULTI_USER databases.
@@ -1483,7 +1483,7 @@ Public NotInheritable Class SilaBranchSeedService
                             "@n", name) Is Nothing Then Continue For
                     Using db = New SqlConnection(DatabaseConnection(serverConnectionString, name))
                         db.Open()
-                        Dim row = SilaBranchServerStore.TryRead(db, Nothing)
+                        Dim row = VelratoBranchServerStore.TryRead(db, Nothing)
                         ' The first database, by name order, that has a branch row wins.
                         If row IsNot Nothing Then
                             database = name
@@ -1528,7 +1528,7 @@ Public NotInheritable Class SilaBranchSeedService
         Dim branchConnection = DatabaseConnection(serverConnectionString, database)
         Using db = New SqlConnection(branchConnection)
             db.Open()
-            row = SilaBranchServerStore.TryRead(db, Nothing)
+            row = VelratoBranchServerStore.TryRead(db, Nothing)
         End Using
         If row Is Nothing Then Return Refusal(SilaBranchSeedCode.NotBranchDatabase, NotBranchText)
 
@@ -1598,7 +1598,7 @@ Public NotInheritable Class SilaBranchSeedService
                 End If
                 Dim companySchema = DatabaseVersion(db)
                 If Not String.IsNullOrWhiteSpace(o.ProgramVersion) AndAlso _
-                        SilaBranchServerStore.CompareVersions(companySchema, o.ProgramVersion) > 0 Then
+                        VelratoBranchServerStore.CompareVersions(companySchema, o.ProgramVersion) > 0 Then
                     Return Refusal(SilaBranchSeedCode.SchemaNewer, SchemaNewerText, _
                         "company=" & companySchema & " program=" & o.ProgramVersion)
                 End If
@@ -1679,7 +1679,7 @@ Public NotInheritable Class SilaBranchSeedService
                     OpenWithRetry(db)
                     ' The rollback backup was taken after the "refreshing" mark, so a restored
                     ' rollback also says "refreshing". Setting "active" here covers that case too.
-                    SilaBranchServerStore.SetState(db, "active")
+                    VelratoBranchServerStore.SetState(db, "active")
                 End Using
                 Exit For
             Catch sqlFailure As SqlException
@@ -1757,7 +1757,7 @@ Public NotInheritable Class SilaBranchSeedService
                     db.Open()
                     ' The previous seed state is read before the restore overwrites it. It holds
                     ' the login name, the second backup folder and the last rollback file.
-                    previousState = SilaBranchServerStore.TryReadState(db, Nothing)
+                    previousState = VelratoBranchServerStore.TryReadState(db, Nothing)
                 End Using
 
                 Dim freeMegabytes = FreeDataMegabytes(m)
@@ -1785,7 +1785,7 @@ Public NotInheritable Class SilaBranchSeedService
                     ' From here the branch row says "refreshing". Every exit after this point has
                     ' to pass through BringBack, which sets it back to "active"; otherwise the
                     ' branch stays marked as refreshing.
-                    SilaBranchServerStore.SetState(machine, "refreshing")
+                    VelratoBranchServerStore.SetState(machine, "refreshing")
                 End Using
                 refreshing = True
                 ' Drops pooled connections to the branch database so they do not count as open
@@ -1829,7 +1829,7 @@ Public NotInheritable Class SilaBranchSeedService
                 ' block restore the rollback backup, instead of only reopening a half-replaced
                 ' database.
                 replaced = True
-                RunRestore(m, info, target, o.BackupPath, SilaBranchServerStore.BuildPlaceholderSql(row), True, o.ExtraBackupPaths)
+                RunRestore(m, info, target, o.BackupPath, VelratoBranchServerStore.BuildPlaceholderSql(row), True, o.ExtraBackupPaths)
                 timings.Add("restore=" & rollbackWatch.Elapsed.TotalSeconds.ToString("0.00", System.Globalization.CultureInfo.InvariantCulture))
 
                 Dim result = FinishBranchDatabase(m, o, target, info, row, previousState, rollbackPath, offlineRows)

@@ -22,7 +22,7 @@ Public NotInheritable Class SilaBranchServerHooks
     Public Shared Sub EnsureComposed(Optional replace As Boolean = False)
         If replace OrElse Guards Is Nothing Then Guards = New SilaBranchModeGuards()
         If replace OrElse OutboxGate Is Nothing Then OutboxGate = New SilaBranchOutboxGate()
-        If replace OrElse OutboxDevice Is Nothing Then OutboxDevice = New SilaBranchOutboxDevice()
+        If replace OrElse OutboxDevice Is Nothing Then OutboxDevice = New VelratoBranchOutboxDevice()
         If replace OrElse BookLoan Is Nothing Then BookLoan = New SilaBranchBookLoan()
     End Sub
 End Class

@@ -46,7 +46,7 @@ Public NotInheritable Class SilaBranchSession
         _cardTreeCostCaptured = False
         _cardTreeCostID = 0
         _branchDefaultCosts = Nothing
-        SilaBranchScope.Invalidate()
+        VelratoBranchScope.Invalidate()
         RaiseEvent WorkBranchChanged(Nothing, EventArgs.Empty)
     End Sub
 
@@ -115,11 +115,11 @@ Public NotInheritable Class SilaBranchSession
     End Function
 
     Private Shared Function Cs() As String
-        Return SilaFinancialStatementsSchemaService.ResolveConnectionString("")
+        Return VelratoFinancialStatementsSchemaService.ResolveConnectionString("")
     End Function
 
     Public Shared Function MainBranchId(cs As String) As Long
-        For Each valueRow As DataRow In SilaBranchService.ReadBranches(cs, True).Rows
+        For Each valueRow As DataRow In VelratoBranchService.ReadBranches(cs, True).Rows
             If Convert.ToBoolean(valueRow("IsMainBranch"), CultureInfo.InvariantCulture) Then
                 Return Convert.ToInt64(valueRow("BranchID"), CultureInfo.InvariantCulture)
             End If
@@ -131,7 +131,7 @@ Public NotInheritable Class SilaBranchSession
         If CanSeeAllBranches() Then Return Nothing
         Dim mainBranch = MainBranchId(cs)
         Dim result As New HashSet(Of Long)
-        For Each id In SilaBranchService.AllowedBranchIds(cs, CLng(TelvaBexModule.OBJ.ToDec(TelvaBexModule.User, Nothing)))
+        For Each id In VelratoBranchService.AllowedBranchIds(cs, CLng(TelvaBexModule.OBJ.ToDec(TelvaBexModule.User, Nothing)))
             ' Entries of 0 or below stand for the main branch and are dropped when there is none.
             ' For example, configured {0, 5} with main branch 2 gives {2, 5}.
             Dim branchId = If(id > 0, id, mainBranch)
@@ -145,7 +145,7 @@ Public NotInheritable Class SilaBranchSession
         Dim userId = CLng(TelvaBexModule.OBJ.ToDec(TelvaBexModule.User, Nothing))
         If userId = 0 Then Return Nothing ' admin can switch to any branch
 
-        Dim configured = SilaBranchService.AllowedBranchIds(cs, userId)
+        Dim configured = VelratoBranchService.AllowedBranchIds(cs, userId)
         ' A user with no positive configured branch and the see-all permission gets Nothing, which
         ' FilterBranches treats as no filter.
         If Not configured.Any(Function(id) id > 0) AndAlso CanSeeAllBranches() Then Return Nothing
@@ -160,11 +160,11 @@ Public NotInheritable Class SilaBranchSession
     End Function
 
     Public Shared Function WorkBranches(cs As String) As DataTable
-        Return FilterBranches(SilaBranchService.ReadBranches(cs, False), WorkBranchIds(cs))
+        Return FilterBranches(VelratoBranchService.ReadBranches(cs, False), WorkBranchIds(cs))
     End Function
 
     Public Shared Function AvailableBranches(cs As String) As DataTable
-        Return FilterBranches(SilaBranchService.ReadBranches(cs, False), AllowedBranchIds(cs))
+        Return FilterBranches(VelratoBranchService.ReadBranches(cs, False), AllowedBranchIds(cs))
     End Function
 
     Private Shared Function FilterBranches(table As DataTable, allowed As HashSet(Of Long)) As DataTable
@@ -214,7 +214,7 @@ Public NotInheritable Class SilaBranchSession
     Private Shared Sub Apply(row As DataRow)
         TelvaBexModule.CurrentBranchID = Convert.ToInt64(row("BranchID"), CultureInfo.InvariantCulture)
         TelvaBexModule.CurrentBranchName = Convert.ToString(row("BranchName"), CultureInfo.InvariantCulture).Trim()
-        SilaBranchScope.Invalidate()
+        VelratoBranchScope.Invalidate()
         ApplyBranchDefaultsToSession(row)
         RaiseEvent WorkBranchChanged(Nothing, EventArgs.Empty)
     End Sub
@@ -299,7 +299,7 @@ Public NotInheritable Class SilaBranchSession
         Try
             If Not FeatureEnabledStrict() Then Return True
             Dim connectionString = Cs()
-            If Not SilaBranchService.SchemaReady(connectionString) Then Throw New InvalidOperationException("تعذر التحقق من فروع الشركة.")
+            If Not VelratoBranchService.SchemaReady(connectionString) Then Throw New InvalidOperationException("تعذر التحقق من فروع الشركة.")
             SilaPermissionEvaluator.Invalidate()
             dt = WorkBranches(connectionString)
             If dt.Rows.Count = 0 Then
@@ -353,9 +353,9 @@ Public NotInheritable Class SilaBranchSession
         ' on any failure.
         If Active() Then Return False
         Try
-            If Not SilaBranchSettings.IsEnabled() Then Return False
+            If Not VelratoBranchSettings.IsEnabled() Then Return False
             Dim connectionString = Cs()
-            If Not SilaBranchService.SchemaReady(connectionString) Then Return False
+            If Not VelratoBranchService.SchemaReady(connectionString) Then Return False
             Dim table = WorkBranches(connectionString)
             If table.Rows.Count = 0 Then Return False
             Dim selectedRow = FindRow(table, DefaultBranchId(connectionString, table))
@@ -363,7 +363,7 @@ Public NotInheritable Class SilaBranchSession
             Apply(selectedRow)
             _workBranchCount = table.Rows.Count
             SilaPermissionEvaluator.Invalidate()
-            SilaReadOnlyDataLoader.ClearSessionCache()
+            VelratoReadOnlyDataLoader.ClearSessionCache()
             Return True
         Catch ex As Exception
             Trace.TraceError("Branch activation after setup failed: " & ex.ToString())
@@ -375,7 +375,7 @@ Public NotInheritable Class SilaBranchSession
     ''' <summary>Work branch switch from main.</summary>
     Public Shared Function SwitchBranch(owner As IWin32Window) As Boolean
         Dim connectionString = Cs()
-        If Not SilaBranchSettings.IsEnabled() OrElse Not SilaBranchService.SchemaReady(connectionString) Then
+        If Not VelratoBranchSettings.IsEnabled() OrElse Not VelratoBranchService.SchemaReady(connectionString) Then
             DevExpress.XtraEditors.XtraMessageBox.Show(owner, "الفروع غير مفعّلة لهذه الشركة.", "الفروع", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Return False
         End If
@@ -403,7 +403,7 @@ Public NotInheritable Class SilaBranchSession
             ' the new branch.
             SilaPermissionEvaluator.Invalidate()
             VelratoSessionContext.Refresh(0)
-            SilaReadOnlyDataLoader.ClearSessionCache()
+            VelratoReadOnlyDataLoader.ClearSessionCache()
             TelvaBexModule.SetUserHistory(0, 0, "تبديل الفرع", "تبديل فرع الجلسة من [ " & oldName & " ] إلى [ " & TelvaBexModule.CurrentBranchName & " ] عند الساعة: " & Now & " ")
         End Using
         Return True

@@ -286,7 +286,7 @@ Public NotInheritable Class SilaBranchSetupService
         ' Caches are cleared after commit and before users are created, so user creation sees the
         ' new roles.
         SilaPermissionEvaluator.Invalidate()
-        SilaWorkspaceAuthorizationService.InvalidateDataScopeCache()
+        VelratoWorkspaceAuthorizationService.InvalidateDataScopeCache()
         ' (د) المستخدمون: كل مستخدم مختار باسم وكلمة مرور ودور ثابت
         For Each u In plan.Users
             Dim userName = (If(u.UserName, "")).Trim()
@@ -313,8 +313,8 @@ Public NotInheritable Class SilaBranchSetupService
                 result.Problems.Add(userName & ": " & ex.Message)
             End Try
         Next
-        SilaBranchScope.Invalidate()
-        SilaReadOnlyDataLoader.ClearSessionCache()  ' أدوار الفرع الجديدة ظاهرة فورًا
+        VelratoBranchScope.Invalidate()
+        VelratoReadOnlyDataLoader.ClearSessionCache()  ' أدوار الفرع الجديدة ظاهرة فورًا
         Return result
     End Function
 

@@ -37,15 +37,15 @@ Public NotInheritable Class SilaBranchSnapshotEnvelope
 
     ''' <summary>مفتاحٌ عشوائيٌّ جديدٌ للمحتوى {ContentKey}: AES(32)||HMAC(32).</summary>
     Public Shared Function NewContentKey() As Byte()
-        Return SilaOfflineCrypto.RandomBytes(ContentKeyLength)
+        Return VelratoOfflineCrypto.RandomBytes(ContentKeyLength)
     End Function
 
     ''' <summary>ختمُ {ContentKey} بالمفتاح العام للجهاز، بترميز Base64.</summary>
     Public Shared Function WrapKey(contentKey() As Byte, devicePublicKeyXml As String) As String
         If contentKey Is Nothing OrElse contentKey.Length <> ContentKeyLength Then
-            Throw New SilaOfflineCryptoException("key")
+            Throw New VelratoOfflineCryptoException("key")
         End If
-        Return Convert.ToBase64String(SilaOfflineCrypto.EncryptFor(devicePublicKeyXml, contentKey))
+        Return Convert.ToBase64String(VelratoOfflineCrypto.EncryptFor(devicePublicKeyXml, contentKey))
     End Function
 
     ''' <summary>حلُّ ختم جهازٍ → {ContentKey}، أو Nothing.</summary>
@@ -55,7 +55,7 @@ Public NotInheritable Class SilaBranchSnapshotEnvelope
             If String.IsNullOrEmpty(wrappedBase64) OrElse String.IsNullOrEmpty(devicePrivateKeyXml) Then Return Nothing
             Dim wrapped() As Byte = Convert.FromBase64String(wrappedBase64)
             Dim content() As Byte = Nothing
-            If Not SilaOfflineCrypto.TryDecryptWith(devicePrivateKeyXml, wrapped, content) Then Return Nothing
+            If Not VelratoOfflineCrypto.TryDecryptWith(devicePrivateKeyXml, wrapped, content) Then Return Nothing
             If content Is Nothing OrElse content.Length <> ContentKeyLength Then
                 ' A result of the wrong length is wiped before it is discarded.
                 If content IsNot Nothing Then Array.Clear(content, 0, content.Length)
@@ -90,7 +90,7 @@ Public NotInheritable Class SilaBranchSnapshotEnvelope
     ' مدخلُ HMAC لكل فطّرة: CIPHER_MAGIC||i(8)||f(1)||IV ثم النصّ المشفّر (Encrypt-then-MAC).
     Private Shared Sub AppendMacHead(mac As IncrementalHash, index As ULong, flags As Byte, iv() As Byte)
         mac.AppendData(CipherMagic, 0, CipherMagic.Length)
-        Dim io() As Byte = SilaOfflineCrypto.UInt64BE(index)
+        Dim io() As Byte = VelratoOfflineCrypto.UInt64BE(index)
         mac.AppendData(io, 0, io.Length)
         mac.AppendData(New Byte() {flags}, 0, 1)
         mac.AppendData(iv, 0, iv.Length)
@@ -98,8 +98,8 @@ Public NotInheritable Class SilaBranchSnapshotEnvelope
 
     ''' <summary>تشفير ملفٍّ فطّرةً فطّرةً: AES-CBC ووسم HMAC-SHA256 لكل فطّرة، مع SHA256 للنصّين؛ يُكتب إلى .part ثم يُنقل.</summary>
     Public Shared Function EncryptFile(plainPath As String, cipherPath As String, contentKey() As Byte, token As Threading.CancellationToken) As SilaBranchSnapshotFileInfo
-        If String.IsNullOrEmpty(plainPath) OrElse String.IsNullOrEmpty(cipherPath) Then Throw New SilaOfflineCryptoException("argument")
-        If contentKey Is Nothing OrElse contentKey.Length <> ContentKeyLength Then Throw New SilaOfflineCryptoException("key")
+        If String.IsNullOrEmpty(plainPath) OrElse String.IsNullOrEmpty(cipherPath) Then Throw New VelratoOfflineCryptoException("argument")
+        If contentKey Is Nothing OrElse contentKey.Length <> ContentKeyLength Then Throw New VelratoOfflineCryptoException("key")
 
         Dim aesKey(TagLength - 1) As Byte
         Dim macKey(TagLength - 1) As Byte
@@ -128,7 +128,7 @@ Public NotInheritable Class SilaBranchSnapshotEnvelope
                 ch(8) = 0 : ch(9) = 1
                 ' DecryptCore rejects any other chunk size as bad_format, so changing ChunkSize
                 ' makes existing files unreadable.
-                Buffer.BlockCopy(SilaOfflineCrypto.UInt32BE(CUInt(ChunkSize)), 0, ch, 10, 4)
+                Buffer.BlockCopy(VelratoOfflineCrypto.UInt32BE(CUInt(ChunkSize)), 0, ch, 10, 4)
                 dst.Write(ch, 0, ch.Length)
                 cipherHash.AppendData(ch, 0, ch.Length)
                 Dim cipherSize As Long = ch.Length
@@ -149,7 +149,7 @@ Public NotInheritable Class SilaBranchSnapshotEnvelope
                     Dim isFinal As Boolean = (nxt = 0)
                     Dim f As Byte = If(isFinal, CByte(1), CByte(0))
                     ' Every chunk gets a fresh random IV, even though all chunks share one key.
-                    Dim iv() As Byte = SilaOfflineCrypto.RandomBytes(16)
+                    Dim iv() As Byte = VelratoOfflineCrypto.RandomBytes(16)
                     aesAlg.IV = iv
                     Dim body() As Byte
                     Using enc As ICryptoTransform = aesAlg.CreateEncryptor()
@@ -165,7 +165,7 @@ Public NotInheritable Class SilaBranchSnapshotEnvelope
                     ' Resetting lets the same HMAC key start clean for the next chunk.
                     Dim tag() As Byte = mac.GetHashAndReset()
 
-                    Dim lenb() As Byte = SilaOfflineCrypto.UInt32BE(CUInt(body.Length))
+                    Dim lenb() As Byte = VelratoOfflineCrypto.UInt32BE(CUInt(body.Length))
                     Dim fb() As Byte = {f}
                     dst.Write(fb, 0, 1) : cipherHash.AppendData(fb, 0, 1)
                     dst.Write(iv, 0, 16) : cipherHash.AppendData(iv, 0, 16)
@@ -187,9 +187,9 @@ Public NotInheritable Class SilaBranchSnapshotEnvelope
                 Loop
                 dst.Flush()
                 info.PlainSize = plainSize
-                info.PlainSha256 = SilaOfflineCrypto.ToHex(plainHash.GetHashAndReset())
+                info.PlainSha256 = VelratoOfflineCrypto.ToHex(plainHash.GetHashAndReset())
                 info.CipherSize = cipherSize
-                info.CipherSha256 = SilaOfflineCrypto.ToHex(cipherHash.GetHashAndReset())
+                info.CipherSha256 = VelratoOfflineCrypto.ToHex(cipherHash.GetHashAndReset())
             End Using
 
             ' Cancellation is checked once more, after the streams close and before the target is
@@ -265,7 +265,7 @@ Public NotInheritable Class SilaBranchSnapshotEnvelope
                 If ch(i) <> CipherMagic(i) Then Return "bad_format"
             Next
             If ch(8) <> 0 OrElse ch(9) <> 1 Then Return "bad_format"
-            If SilaOfflineCrypto.ReadUInt32BE(ch, 10) <> ChunkSize Then Return "bad_format"
+            If VelratoOfflineCrypto.ReadUInt32BE(ch, 10) <> ChunkSize Then Return "bad_format"
 
             Using dst As New FileStream(part, FileMode.Create, FileAccess.Write, FileShare.None, 81920, FileOptions.SequentialScan),
                   plainHash As IncrementalHash = IncrementalHash.CreateHash(HashAlgorithmName.SHA256),
@@ -293,7 +293,7 @@ Public NotInheritable Class SilaBranchSnapshotEnvelope
                     Dim isFinal As Boolean = (f = 1)
                     If ReadFill(cs, iv, 16) < 16 Then Return "altered"
                     If ReadFill(cs, lenb, 4) < 4 Then Return "altered"
-                    Dim clen As Long = SilaOfflineCrypto.ReadUInt32BE(lenb, 0)
+                    Dim clen As Long = VelratoOfflineCrypto.ReadUInt32BE(lenb, 0)
                     ' Reject before reading, so ctBuf (ChunkSize + 16 bytes) cannot overflow. The
                     ' length must also be at least one AES block and a multiple of 16.
                     If clen < 16 OrElse clen > ChunkSize + 16 OrElse clen Mod 16 <> 0 Then Return "altered"
@@ -308,7 +308,7 @@ Public NotInheritable Class SilaBranchSnapshotEnvelope
                     ' the padding check. A mismatch on chunk 0 is reported as wrong_key, because a
                     ' wrong key fails there first. Once chunk 0 passes, the key is proven, so any
                     ' later mismatch means altered.
-                    If Not SilaOfflineCrypto.FixedTimeEquals(mac.GetHashAndReset(), tagbuf) Then
+                    If Not VelratoOfflineCrypto.FixedTimeEquals(mac.GetHashAndReset(), tagbuf) Then
                         Return If(index = 0UL, "wrong_key", "altered")
                     End If
 
@@ -339,7 +339,7 @@ Public NotInheritable Class SilaBranchSnapshotEnvelope
                     index += 1UL
                 Loop
                 dst.Flush()
-                Dim plainHex As String = SilaOfflineCrypto.ToHex(plainHash.GetHashAndReset())
+                Dim plainHex As String = VelratoOfflineCrypto.ToHex(plainHash.GetHashAndReset())
                 ' The expected hash is optional. It is trimmed and compared without regard to
                 ' case.
                 If Not String.IsNullOrEmpty(expectedPlainSha256) AndAlso
@@ -355,7 +355,7 @@ Public NotInheritable Class SilaBranchSnapshotEnvelope
 
     Private Shared Function IsHex64(text As String) As Boolean
         Dim d() As Byte = Nothing
-        Return SilaOfflineCrypto.TryFromHex(text, TagLength, d)
+        Return VelratoOfflineCrypto.TryFromHex(text, TagLength, d)
     End Function
 
     Private Shared Function IsValidManifest(m As SilaBranchSnapshotManifest) As Boolean
@@ -423,25 +423,25 @@ Public NotInheritable Class SilaBranchSnapshotEnvelope
             ks.Add(ko)
         Next
         o("keys") = ks
-        Return SilaOfflineCanonicalJson.Write(o)
+        Return VelratoOfflineCanonicalJson.Write(o)
     End Function
 
     ''' <summary>البيان الموقّع: SILASNAP||00 01||jsonlen(4)||canonJson||MEND||siglen(4)||sig.</summary>
     Public Shared Function SignManifest(manifest As SilaBranchSnapshotManifest, companyPrivateKeyXml As String) As Byte()
-        If Not IsValidManifest(manifest) Then Throw New SilaOfflineCryptoException("manifest")
+        If Not IsValidManifest(manifest) Then Throw New VelratoOfflineCryptoException("manifest")
         Dim jsonBytes() As Byte = Encoding.UTF8.GetBytes(ManifestJson(manifest))
         Using ms As New MemoryStream()
             ms.Write(ManifestMagic, 0, 8)
             ms.WriteByte(0) : ms.WriteByte(1)
-            Dim lenb() As Byte = SilaOfflineCrypto.UInt32BE(CUInt(jsonBytes.Length))
+            Dim lenb() As Byte = VelratoOfflineCrypto.UInt32BE(CUInt(jsonBytes.Length))
             ms.Write(lenb, 0, 4)
             ms.Write(jsonBytes, 0, jsonBytes.Length)
             ' The signature covers the SHA-256 of magic, version, length and JSON only. MEND and
             ' the signature length are outside it, so the hash is taken before they are written.
-            Dim headHash() As Byte = SilaOfflineCrypto.Sha256Bytes(ms.ToArray())
-            Dim sig() As Byte = SilaOfflineCrypto.Sign(headHash, companyPrivateKeyXml)
+            Dim headHash() As Byte = VelratoOfflineCrypto.Sha256Bytes(ms.ToArray())
+            Dim sig() As Byte = VelratoOfflineCrypto.Sign(headHash, companyPrivateKeyXml)
             ms.Write(ManifestEnd, 0, 4)
-            Dim siglen() As Byte = SilaOfflineCrypto.UInt32BE(CUInt(sig.Length))
+            Dim siglen() As Byte = VelratoOfflineCrypto.UInt32BE(CUInt(sig.Length))
             ms.Write(siglen, 0, 4)
             ms.Write(sig, 0, sig.Length)
             Return ms.ToArray()
@@ -459,7 +459,7 @@ Public NotInheritable Class SilaBranchSnapshotEnvelope
                 If bytes(i) <> ManifestMagic(i) Then Return res
             Next
             If bytes(8) <> 0 OrElse bytes(9) <> 1 Then Return res
-            Dim jsonlen As Long = SilaOfflineCrypto.ReadUInt32BE(bytes, 10)
+            Dim jsonlen As Long = VelratoOfflineCrypto.ReadUInt32BE(bytes, 10)
             If jsonlen <= 0 OrElse jsonlen > MaxManifestJson Then
                 res.Status = "file_altered"
                 Return res
@@ -477,7 +477,7 @@ Public NotInheritable Class SilaBranchSnapshotEnvelope
                     Return res
                 End If
             Next
-            Dim siglen As Long = SilaOfflineCrypto.ReadUInt32BE(bytes, CInt(aend) + 4)
+            Dim siglen As Long = VelratoOfflineCrypto.ReadUInt32BE(bytes, CInt(aend) + 4)
             ' The signature must end exactly at the end of the input. Example: jsonlen 500 gives
             ' aend 514; with a 256-byte signature the total must be 514 + 8 + 256 = 778.
             If siglen <= 0 OrElse siglen > 1024 OrElse aend + 8 + siglen <> bytes.Length Then
@@ -488,7 +488,7 @@ Public NotInheritable Class SilaBranchSnapshotEnvelope
             Buffer.BlockCopy(bytes, 0, head, 0, CInt(aend))
             Dim sig(CInt(siglen) - 1) As Byte
             Buffer.BlockCopy(bytes, CInt(aend) + 8, sig, 0, CInt(siglen))
-            If Not SilaOfflineCrypto.Verify(SilaOfflineCrypto.Sha256Bytes(head), sig, companyPublicKeyXml) Then
+            If Not VelratoOfflineCrypto.Verify(VelratoOfflineCrypto.Sha256Bytes(head), sig, companyPublicKeyXml) Then
                 res.Status = "file_altered"
                 Return res
             End If

@@ -54,11 +54,11 @@ Friend NotInheritable Class SilaBranchStartupIdentity
         Try
             ' Only companies that already have a branch profile are refreshed. A profile is never
             ' created here.
-            If Not SilaBranchProfileStore.HasAny Then Return
-            If SilaBranchProfileStore.TryLoad(company) Is Nothing Then Return
+            If Not VelratoBranchProfileStore.HasAny Then Return
+            If VelratoBranchProfileStore.TryLoad(company) Is Nothing Then Return
             Dim captured = CaptureCurrent(company)
             If captured IsNot Nothing Then
-                SilaBranchProfileStore.RememberIdentity(company, captured)
+                VelratoBranchProfileStore.RememberIdentity(company, captured)
             End If
         Catch ex As Exception When TypeOf ex IsNot OutOfMemoryException
             Trace.WriteLine("Branch identity could not be recorded: " & ex.GetType.Name)
@@ -95,7 +95,7 @@ Friend NotInheritable Class SilaBranchStartupIdentity
         Dim source = "legacy"
         Dim businessId As Guid? = Guid.Empty
         Dim registryServerKey = If(String.IsNullOrEmpty(configuration), Nothing, RegistryScope(configuration))
-        Dim captured = SilaBranchProfileStore.TryLoad(company)
+        Dim captured = VelratoBranchProfileStore.TryLoad(company)
         Dim remembered = If(captured Is Nothing, Nothing, captured.RememberedIdentity)
         ' The cloud path needs a snapshot with a cloud business id. It is taken under online
         ' binding, or for a service call that has a snapshot.
@@ -128,7 +128,7 @@ Friend NotInheritable Class SilaBranchStartupIdentity
         ElseIf SilaActivationRuntime.CaptureLicenseWork().Route <> SilaLicenseRoute.Legacy Then
             Return Nothing
         End If
-        Return SilaBranchLicence.Evaluate(Nothing, company, machine, Date.UtcNow,
+        Return VelratoBranchLicence.Evaluate(Nothing, company, machine, Date.UtcNow,
                                           Function(savedUtc) SilaDeviceIdentity.SavedStatePrecedesCloneMark(
                                               SilaDeviceIdentity.CloneDetectedAtUtc, savedUtc),
                                           source, Convert.ToString(SystemTypeName), businessId, registryServerKey)
@@ -137,8 +137,8 @@ Friend NotInheritable Class SilaBranchStartupIdentity
     Friend Shared Sub ObserveCloudDenial(tenant As Guid, database As String, business As Guid, observedUtc As Date)
         If tenant = Guid.Empty Then Return
         Try
-            If Not SilaBranchProfileStore.HasAny Then Return
-            For Each profile In SilaBranchProfileStore.ListAll
+            If Not VelratoBranchProfileStore.HasAny Then Return
+            For Each profile In VelratoBranchProfileStore.ListAll
                 Dim captured = profile.RememberedIdentity
                 If captured Is Nothing OrElse captured.CloudTenantId <> tenant OrElse captured.CloudBusinessId = Guid.Empty Then Continue For
                 ' With a database named, only that company's profile for that business is marked.
@@ -147,13 +147,13 @@ Friend NotInheritable Class SilaBranchStartupIdentity
                 If Not String.IsNullOrEmpty(database) AndAlso (Not String.Equals(database, profile.CompanyDatabase,
                     StringComparison.OrdinalIgnoreCase) OrElse captured.CloudBusinessId <> business) Then Continue For
                 Try
-                    SilaBranchLicence.RecordCloudDenial(Nothing, profile.CompanyDatabase, captured.CloudBusinessId, observedUtc)
+                    VelratoBranchLicence.RecordCloudDenial(Nothing, profile.CompanyDatabase, captured.CloudBusinessId, observedUtc)
                 Catch ex As Exception When TypeOf ex IsNot OutOfMemoryException
                     Trace.WriteLine("Branch cloud denial write failed: " & ex.GetType.Name)
                     ' If the denial cannot be written, the grant is voided instead, so an earlier
                     ' grant is not left usable.
                     Try
-                        SilaBranchLicence.InvalidateGrant(Nothing, profile.CompanyDatabase)
+                        VelratoBranchLicence.InvalidateGrant(Nothing, profile.CompanyDatabase)
                     Catch secondary As Exception When TypeOf secondary IsNot OutOfMemoryException
                         Trace.WriteLine("Branch grant invalidation failed: " & secondary.GetType.Name)
                     End Try
@@ -230,7 +230,7 @@ Friend NotInheritable Class SilaBranchStartupIdentity
     Friend Shared Async Function ReadOnlineAsync(configuration As String, company As String) As Task(Of VelratoCompanyStartupIdentity)
         ' The connect timeout of 8 seconds sits inside the overall wait of 12 seconds.
         Dim connection As New SqlClient.SqlConnectionStringBuilder(configuration) With {.ConnectTimeout = 8}
-        Dim pending = Task.Run(Function() SilaCompanyBusinessRegistry.CaptureForStartup(connection.ConnectionString, company))
+        Dim pending = Task.Run(Function() VelratoCompanyBusinessRegistry.CaptureForStartup(connection.ConnectionString, company))
         If Await Task.WhenAny(pending, Task.Delay(TimeSpan.FromSeconds(12))) IsNot pending Then
             ' After a timeout the query keeps running. This continuation observes its later fault
             ' so the exception is not left unobserved.

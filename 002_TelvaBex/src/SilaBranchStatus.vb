@@ -79,7 +79,7 @@ Public NotInheritable Class SilaBranchStatus
     ''' أو معرّف الطلب Request.OfflineDevice (= PosDevice.DeviceCode) — وكلاهما يطابق PosDevice.Machine.</summary>
     Public Shared Function Load(companyCs As String) As DataTable
         Dim t = EmptyTable()
-        Dim targets = SilaBranchLocalCopyRegistry.ReadAll(companyCs)
+        Dim targets = VelratoBranchLocalCopyRegistry.ReadAll(companyCs)
         ' With no registered branches, the table is returned empty and the database is not opened.
         If targets.Count = 0 Then Return t
 

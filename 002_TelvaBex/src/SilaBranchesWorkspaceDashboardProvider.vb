@@ -58,7 +58,7 @@ Public NotInheritable Class SilaBranchesWorkspaceDashboardProvider
         Dim dimension As String = ResolveDimension(context, amountsAllowed)
         ' The feature check runs before the session check. A company with no branches gets the
         ' setup hint instead of the re-login hint.
-        If Not Await SilaBranchSettings.IsEnabledCachedAsync(cancellationToken) Then
+        If Not Await VelratoBranchSettings.IsEnabledCachedAsync(cancellationToken) Then
             Return FeatureOffSnapshot(FeatureOffTitle, FeatureOffHint)
         End If
         If Not SilaBranchSession.Active() Then
@@ -579,7 +579,7 @@ Public NotInheritable Class SilaBranchesWorkspaceDashboardProvider
         }
         ' When branches are off, the result is an empty page with TotalRows 0 and no Rows table.
         ' Unlike LoadAsync, load failures after this point propagate to the caller.
-        If Not Await SilaBranchSettings.IsEnabledCachedAsync(cancellationToken) OrElse Not SilaBranchSession.Active() Then
+        If Not Await VelratoBranchSettings.IsEnabledCachedAsync(cancellationToken) OrElse Not SilaBranchSession.Active() Then
             Return page
         End If
         Dim data As BranchDashboardData = Await GetDataAsync(context, cancellationToken)
@@ -624,8 +624,8 @@ Public NotInheritable Class SilaBranchesWorkspaceDashboardProvider
         ' period covering days 11 to 20 of a month compares with days 1 to 10.
         Dim previousFrom As Date = currentFrom.AddDays(-days)
         Dim previousTo As Date = currentFrom.AddDays(-1.0)
-        Dim cs As String = SilaFinancialStatementsSchemaService.ResolveConnectionString("")
-        Dim allowed As HashSet(Of Long) = SilaBranchScope.AllowedForPicker()
+        Dim cs As String = VelratoFinancialStatementsSchemaService.ResolveConnectionString("")
+        Dim allowed As HashSet(Of Long) = VelratoBranchScope.AllowedForPicker()
         ' The allowed ids are sorted so that the same set always produces the same key.
         ' CanViewAmounts is not part of the key because the cached data is raw, and amounts are
         ' hidden only when the snapshot and detail table are built.

@@ -98,7 +98,7 @@ Public NotInheritable Class SilaBusinessRules
         If IsInventoryAnalyticsMeasure(measure) OrElse String.Equals(measure, "inventory_value_report", StringComparison.OrdinalIgnoreCase) Then
             Return "list_report"
         End If
-        If SilaCanonicalTerms.ContainsAny(userText, {"قائمة", "تقرير", "اعرض", "contains", "كل", "جميع"}) AndAlso SilaCanonicalTerms.ContainsAny(userText, {"صنف", "اصناف", "الأصناف", "الاصناف", "مخزون", "رصيد", "سعر", "تكلفة", "تصنيف", "مجموعة"}) Then
+        If VelratoCanonicalTerms.ContainsAny(userText, {"قائمة", "تقرير", "اعرض", "contains", "كل", "جميع"}) AndAlso VelratoCanonicalTerms.ContainsAny(userText, {"صنف", "اصناف", "الأصناف", "الاصناف", "مخزون", "رصيد", "سعر", "تكلفة", "تصنيف", "مجموعة"}) Then
             Return "list_report"
         End If
         If measure = "item_movement" OrElse action = "movement" Then
@@ -118,11 +118,11 @@ Public NotInheritable Class SilaBusinessRules
             Return "aggregate"
         End If
 
-        If SilaCanonicalTerms.ContainsAny(userText, ItemListCues) Then
+        If VelratoCanonicalTerms.ContainsAny(userText, ItemListCues) Then
             Return "list_report"
         End If
 
-        If HasAnyNumericItemFilter(plan) OrElse SilaCanonicalTerms.ContainsAny(userText, {"أكبر من", "اكبر من", "أقل من", "اقل من", "يساوي", "لا يساوي", "فوق", "تحت", "سالب", "موجب", "صفر", "عند الطلب"}) Then
+        If HasAnyNumericItemFilter(plan) OrElse VelratoCanonicalTerms.ContainsAny(userText, {"أكبر من", "اكبر من", "أقل من", "اقل من", "يساوي", "لا يساوي", "فوق", "تحت", "سالب", "موجب", "صفر", "عند الطلب"}) Then
             If measure = "item_balance" OrElse measure = "item_details" OrElse hasRequestedFields Then
                 Return "list_report"
             End If
@@ -149,11 +149,11 @@ Public NotInheritable Class SilaBusinessRules
     End Function
 
     Public Shared Function IsInventoryValueReportRequestText(ByVal userText As String) As Boolean
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(If(userText, "")).ToLowerInvariant()
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(userText, "")).ToLowerInvariant()
         If normalized = "" Then Return False
-        Dim hasInventoryTerm = SilaCanonicalTerms.ContainsAny(normalized, {U("06270643062806276"), U("062806270645061C"), "inventory value"})
+        Dim hasInventoryTerm = VelratoCanonicalTerms.ContainsAny(normalized, {U("06270643062806276"), U("062806270645061C"), "inventory value"})
         If Not hasInventoryTerm Then Return False
-        Dim hasReportIntent = SilaCanonicalTerms.ContainsAny(
+        Dim hasReportIntent = VelratoCanonicalTerms.ContainsAny(
             normalized,
             {U("06270639062706510B"), U("0643 0634 0641"), U("0642 0627 0626 0645 0629"), U("0642 0627 0626 0645 0647"), U("06427225061106440641063A063B063F"), U("0633063906310020062706350648063A043C063A"), U("06270623060806440B"), U("0633 0639 0631 0020 0627 0644 0643 0644 0641 0629"), U("0633 0639 0631 0020 0627 0644 0643 0644 0641 0647"), U("0627 0644 0633 0639 0631 0020 0627 0644 0623 0648 0644"), U("0627 0644 0633 0639 0631 0020 0627 0644 0627 0648 0644"), U("0627440060063F60061F41"), U("0633063906310020062706230648060706440006230648063A"), U("0633063906310020062706270648060706440006270648062A"), "pdf", "report"}
         )
@@ -161,24 +161,24 @@ Public NotInheritable Class SilaBusinessRules
     End Function
 
     Public Shared Function DetectInventoryValueBasis(ByVal userText As String) As String
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(If(userText, "")).ToLowerInvariant()
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(userText, "")).ToLowerInvariant()
         If normalized = "" Then
             Return "cost"
         End If
-        If SilaCanonicalTerms.ContainsAny(normalized, {U("062706440633063906310020063706630627045B"), U("06270644063306"), "third price", "price3", "price 3"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalized, {U("062706440633063906310020063706630627045B"), U("06270644063306"), "third price", "price3", "price 3"}) Then
             Return "price3"
         End If
-        If SilaCanonicalTerms.ContainsAny(normalized, {U("0627063906410622045800640647063A0020062706380648062A062D0646"), U("0647060706170652044A06230020063A06310627063006430644"), U("0633063906310020062706360648060C00440622"), U("0633063906310020062706340643064400410622"), "second price", "price2", "price 2"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalized, {U("0627063906410622045800640647063A0020062706380648062A062D0646"), U("0647060706170652044A06230020063A06310627063006430644"), U("0633063906310020062706360648060C00440622"), U("0633063906310020062706340643064400410622"), "second price", "price2", "price 2"}) Then
             Return "price2"
         End If
-        If SilaCanonicalTerms.ContainsAny(normalized, {U("0627 0644 0633 0639 0631 0020 0627 0644 0623 0648 0644"), U("0627 0644 0633 0639 0631 0020 0627 0644 0627 0648 0644"), U("0633 0639 0631 0020 0623 0648 0644"), U("0633 0639 0631 0020 0627 0648 0644"), "first price", "price1", "price 1"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalized, {U("0627 0644 0633 0639 0631 0020 0627 0644 0623 0648 0644"), U("0627 0644 0633 0639 0631 0020 0627 0644 0627 0648 0644"), U("0633 0639 0631 0020 0623 0648 0644"), U("0633 0639 0631 0020 0627 0648 0644"), "first price", "price1", "price 1"}) Then
             Return "price1"
         End If
         Return "cost"
     End Function
 
     Public Shared Function NormalizeInventoryValueBasis(ByVal value As String) As String
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant().Trim()
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant().Trim()
         If normalized = "price1" OrElse normalized = "price_1" OrElse normalized = "first" OrElse normalized = "first_price" OrElse normalized = U("0627 0644 0633 0639 0631 0020 0627 0644 0623 0648 0644") OrElse normalized = U("0627 0644 0633 0639 0631 0020 0627 0644 0627 0648 0644") OrElse normalized = U("0633 0639 0631 0020 0623 0648 0644") OrElse normalized = U("0633 0639 0631 0020 0627 0648 0644") Then
             Return "price1"
         End If
@@ -204,25 +204,25 @@ Public NotInheritable Class SilaBusinessRules
         End Select
     End Function
     Public Shared Function IsJournalMovementReportRequestText(ByVal userText As String) As Boolean
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(If(userText, "")).ToLowerInvariant()
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(userText, "")).ToLowerInvariant()
         If normalized = "" Then Return False
-        Return SilaCanonicalTerms.ContainsAny(
+        Return VelratoCanonicalTerms.ContainsAny(
             normalized,
             {U("064806273603062C"), U("064906330648062C"), U("064406450648063306000648062A063106570622062A0020062A0644063A064302"), U("063F0641063A"), U("0641062107"), U("06440641064900"), "journal movement", "daily journals"}
         )
     End Function
     Public Shared Function IsJournalMovementGroupReportRequestText(ByVal userText As String) As Boolean
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(If(userText, "")).ToLowerInvariant()
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(userText, "")).ToLowerInvariant()
         If normalized = "" Then Return False
         If Not IsJournalMovementReportRequestText(normalized) Then Return False
-        Return SilaCanonicalTerms.ContainsAny(
+        Return VelratoCanonicalTerms.ContainsAny(
             normalized,
             {U("063A0062A064602"), U("0645067906630638003300006906330647067906580003060A"), U("064506310643060606"), U("0627440020063F0641063A"), "group", "grouped", "summary"}
         )
     End Function
 
     Public Shared Function DetectInventoryAnalyticsMeasure(ByVal userText As String) As String
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(If(userText, "")).ToLowerInvariant()
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(userText, "")).ToLowerInvariant()
         If normalized = "" Then Return ""
         If Regex.IsMatch(normalized, "(^|\s)حركة\s+(صنف|الأصناف|الاصناف|المخزون|مخزن)(\s|$)", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant) Then
             Return ""
@@ -230,37 +230,37 @@ Public NotInheritable Class SilaBusinessRules
         If IsInventoryValueReportRequestText(normalized) Then
             Return "inventory_value_report"
         End If
-        If SilaCanonicalTerms.ContainsAny(normalized, {U("06270643062806276"), U("062806270645061C"), "inventory value"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalized, {U("06270643062806276"), U("062806270645061C"), "inventory value"}) Then
             Return "inventory_value"
         End If
-        If SilaCanonicalTerms.ContainsAny(normalized, {"ربحية صنف", "ربح صنف", "أرباح صنف", "ارباح صنف", "ربحية الأصناف", "ربحية الاصناف"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalized, {"ربحية صنف", "ربح صنف", "أرباح صنف", "ارباح صنف", "ربحية الأصناف", "ربحية الاصناف"}) Then
             Return "item_profitability"
         End If
-        If SilaCanonicalTerms.ContainsAny(normalized, {"ربحية فاتورة", "ربح فاتورة", "أرباح فاتورة", "ارباح فاتورة"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalized, {"ربحية فاتورة", "ربح فاتورة", "أرباح فاتورة", "ارباح فاتورة"}) Then
             Return "item_profitability"
         End If
-        If SilaCanonicalTerms.ContainsAny(normalized, {"لم تبع", "لم يبع", "بدون مبيعات", "لا يوجد مبيعات", "غير مباعة"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalized, {"لم تبع", "لم يبع", "بدون مبيعات", "لا يوجد مبيعات", "غير مباعة"}) Then
             Return "unsold_items"
         End If
-        If SilaCanonicalTerms.ContainsAny(normalized, {"راكدة", "راكد", "بطيئة الحركة", "بطيء الحركة", "قليلة الحركة"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalized, {"راكدة", "راكد", "بطيئة الحركة", "بطيء الحركة", "قليلة الحركة"}) Then
             Return "slow_moving_items"
         End If
-        If SilaCanonicalTerms.ContainsAny(normalized, {"رصيد مرتفع وحركة بطيئة", "رصيد عالي وحركة بطيئة", "مخزون زائد بطيء"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalized, {"رصيد مرتفع وحركة بطيئة", "رصيد عالي وحركة بطيئة", "مخزون زائد بطيء"}) Then
             Return "overstock_slow_moving"
         End If
-        If SilaCanonicalTerms.ContainsAny(normalized, {"نافد", "نافدة", "نفذ", "الرصيد صفر", "رصيد صفر", "out of stock"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalized, {"نافد", "نافدة", "نفذ", "الرصيد صفر", "رصيد صفر", "out of stock"}) Then
             Return "out_of_stock_items"
         End If
-        If SilaCanonicalTerms.ContainsAny(normalized, {"الرصيد قليل", "رصيد قليل", "أقل من حد", "اقل من حد", "حد الطلب", "low stock"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalized, {"الرصيد قليل", "رصيد قليل", "أقل من حد", "اقل من حد", "حد الطلب", "low stock"}) Then
             Return "low_stock_items"
         End If
-        If SilaCanonicalTerms.ContainsAny(normalized, {"الأقل مبيعًا", "الاقل مبيعا", "أقل مبيع", "اقل مبيع"}) OrElse Regex.IsMatch(normalized, "(اقل|أقل).{0,35}مبيع|مبيع.{0,35}(اقل|أقل)", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant) Then
+        If VelratoCanonicalTerms.ContainsAny(normalized, {"الأقل مبيعًا", "الاقل مبيعا", "أقل مبيع", "اقل مبيع"}) OrElse Regex.IsMatch(normalized, "(اقل|أقل).{0,35}مبيع|مبيع.{0,35}(اقل|أقل)", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant) Then
             Return "least_sold_items"
         End If
-        If SilaCanonicalTerms.ContainsAny(normalized, {"الأكثر مبيعًا", "الاكثر مبيعا", "أكثر مبيع", "اكثر مبيع"}) OrElse Regex.IsMatch(normalized, "(اكثر|أكثر).{0,35}مبيع|مبيع.{0,35}(اكثر|أكثر)", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant) Then
+        If VelratoCanonicalTerms.ContainsAny(normalized, {"الأكثر مبيعًا", "الاكثر مبيعا", "أكثر مبيع", "اكثر مبيع"}) OrElse Regex.IsMatch(normalized, "(اكثر|أكثر).{0,35}مبيع|مبيع.{0,35}(اكثر|أكثر)", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant) Then
             Return "most_sold_items"
         End If
-        If SilaCanonicalTerms.ContainsAny(normalized, {"المخزون زائد", "الرصيد عالي"}) AndAlso SilaCanonicalTerms.ContainsAny(normalized, {"بطيء", "بطيئة", "راكد", "راكدة"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalized, {"المخزون زائد", "الرصيد عالي"}) AndAlso VelratoCanonicalTerms.ContainsAny(normalized, {"بطيء", "بطيئة", "راكد", "راكدة"}) Then
             Return "overstock_slow_moving"
         End If
         Return ""
@@ -320,11 +320,11 @@ Public NotInheritable Class SilaBusinessRules
         Dim userText = If(plan.UserText, "")
         If measure <> "item_movement" AndAlso action <> "movement" Then Return False
         If ContainsItemMovementEntityCue(userText) Then Return False
-        Return SilaCanonicalTerms.ContainsAny(userText, {"حركة المخزون", "حركة مخزن", "حركة الأصناف", "حركة الاصناف", "تقرير المخزون", "حركة كل الأصناف", "حركة كل الاصناف"})
+        Return VelratoCanonicalTerms.ContainsAny(userText, {"حركة المخزون", "حركة مخزن", "حركة الأصناف", "حركة الاصناف", "تقرير المخزون", "حركة كل الأصناف", "حركة كل الاصناف"})
     End Function
 
     Public Shared Function ContainsItemMovementEntityCue(ByVal text As String) As Boolean
-        Return SilaCanonicalTerms.ContainsAny(
+        Return VelratoCanonicalTerms.ContainsAny(
             text,
             {"حركة صنف", "حركة مادة", "الصنف", "صنف", "الباركود", "باركود", "الكود", "كود", "حركة صنف باسم", "حركة صنف رقم"}
         )
@@ -348,7 +348,7 @@ Public NotInheritable Class SilaBusinessRules
             hasAccountEntity = HasEntityCandidate(plan.Entities.Account) OrElse HasEntityCandidate(plan.Entities.Customer)
         End If
 
-        If measure = "account_statement" OrElse measure = "account_statement_with_items" OrElse action = "statement" OrElse SilaCanonicalTerms.ContainsAny(userText, {"كشف حساب", "حركة حساب", "كشف"}) Then
+        If measure = "account_statement" OrElse measure = "account_statement_with_items" OrElse action = "statement" OrElse VelratoCanonicalTerms.ContainsAny(userText, {"كشف حساب", "حركة حساب", "كشف"}) Then
             Return "statement"
         End If
 
@@ -359,7 +359,7 @@ Public NotInheritable Class SilaBusinessRules
             Return "list_report"
         End If
 
-        If SilaCanonicalTerms.ContainsAny(userText, DebtorTerms) OrElse SilaCanonicalTerms.ContainsAny(userText, CreditorTerms) Then
+        If VelratoCanonicalTerms.ContainsAny(userText, DebtorTerms) OrElse VelratoCanonicalTerms.ContainsAny(userText, CreditorTerms) Then
             If IsAccountRankingIntent(plan) Then
                 Return "ranking"
             End If
@@ -392,7 +392,7 @@ Public NotInheritable Class SilaBusinessRules
             Return "list_report"
         End If
 
-        If SilaCanonicalTerms.ContainsAny(userText, AccountListCues) Then
+        If VelratoCanonicalTerms.ContainsAny(userText, AccountListCues) Then
             If IsAccountCountAggregateIntent(plan) OrElse IsAccountTotalAggregateIntent(plan) Then
                 Return "aggregate"
             End If
@@ -436,36 +436,36 @@ Public NotInheritable Class SilaBusinessRules
     End Function
 
     Public Shared Function IsReceiptReportText(ByVal text As String) As Boolean
-        Return SilaCanonicalTerms.ContainsAny(text, ReceiptTerms)
+        Return VelratoCanonicalTerms.ContainsAny(text, ReceiptTerms)
     End Function
 
     Public Shared Function IsInvoiceReportText(ByVal text As String) As Boolean
-        Return SilaCanonicalTerms.ContainsAny(text, InvoiceTerms)
+        Return VelratoCanonicalTerms.ContainsAny(text, InvoiceTerms)
     End Function
 
     Public Shared Function IsInvoiceMovementReportRequestText(ByVal text As String) As Boolean
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(If(text, ""))
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(text, ""))
         If normalized = "" Then Return False
-        Return SilaCanonicalTerms.ContainsAny(normalized, {"تقرير حركة فواتير", "حركة فواتير", "حركة المبيعات", "حركة المشتريات", "حركة فواتير المبيعات", "حركة فواتير المشتريات", "تقرير الفواتير", "حركة الفاتورة"})
+        Return VelratoCanonicalTerms.ContainsAny(normalized, {"تقرير حركة فواتير", "حركة فواتير", "حركة المبيعات", "حركة المشتريات", "حركة فواتير المبيعات", "حركة فواتير المشتريات", "تقرير الفواتير", "حركة الفاتورة"})
     End Function
 
     Public Shared Function IsInvoiceDetailSingleRequestText(ByVal text As String) As Boolean
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(If(text, ""))
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(text, ""))
         If normalized = "" Then Return False
-        If Not SilaCanonicalTerms.ContainsAny(normalized, {"فاتورة", "فواتير"}) Then Return False
-        If SilaCanonicalTerms.ContainsAny(normalized, {"تقرير حركة فواتير", "حركة فواتير", "حركة المبيعات", "حركة المشتريات", "حركة فواتير المبيعات", "حركة فواتير المشتريات", "تقرير الفواتير"}) Then Return False
+        If Not VelratoCanonicalTerms.ContainsAny(normalized, {"فاتورة", "فواتير"}) Then Return False
+        If VelratoCanonicalTerms.ContainsAny(normalized, {"تقرير حركة فواتير", "حركة فواتير", "حركة المبيعات", "حركة المشتريات", "حركة فواتير المبيعات", "حركة فواتير المشتريات", "تقرير الفواتير"}) Then Return False
         Dim reqClause = "(?:رقم|فاتورة\s+رقم|رقم\s+فاتورة)\s*[0-9]+"
         If Regex.IsMatch(normalized, reqClause, RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant) Then Return True
-        If SilaCanonicalTerms.ContainsAny(normalized, {"اطبع", "اطبيع", "طباعة", "اعرض", "ارسل"}) AndAlso Regex.IsMatch(normalized, reqClause, RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant) Then Return True
+        If VelratoCanonicalTerms.ContainsAny(normalized, {"اطبع", "اطبيع", "طباعة", "اعرض", "ارسل"}) AndAlso Regex.IsMatch(normalized, reqClause, RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant) Then Return True
         If Regex.IsMatch(normalized, "(?:^|\s)فاتورة\s+.*" & reqClause, RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant) Then Return True
         Return False
     End Function
 
     Public Shared Function IsInvoiceDetailBatchRequestText(ByVal text As String) As Boolean
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(If(text, ""))
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(text, ""))
         If normalized = "" Then Return False
         If IsInvoiceMovementReportRequestText(normalized) Then Return False
-        If SilaCanonicalTerms.ContainsAny(
+        If VelratoCanonicalTerms.ContainsAny(
             normalized,
             {U("064706270009069006660609020005010502060502050201020007000D020200060C000D02050202000B02070009000D020000060C020702020002000C0252"),
              U("064706270009069006660609020005010502060502050201020007000D020200060C000D02050202000B02070009000D020000060C02070202000D82"),
@@ -482,7 +482,7 @@ Public NotInheritable Class SilaBusinessRules
              U("0625064806300627062006270632049600"),
              "اطبع فواتير", "اطبع كل فواتير", "اطبع جميع فواتير", "اطبع الفواتير", "اطبيع فواتير", "اطبيع كل فوايتر", "ارسل فواتير", "طباعة فواتير"}
         ) Then Return True
-        Return SilaCanonicalTerms.ContainsAny(normalized, {"اطبع فواتير", "كل فواتير", "طباعة فواتير", "جميع فواتير"})
+        Return VelratoCanonicalTerms.ContainsAny(normalized, {"اطبع فواتير", "كل فواتير", "طباعة فواتير", "جميع فواتير"})
     End Function
 
     Public Shared Function IsInvoiceDetailPlan(ByVal plan As SilaQueryPlan) As Boolean
@@ -492,23 +492,23 @@ Public NotInheritable Class SilaBusinessRules
     End Function
 
     Public Shared Function IsReceiptDetailSingleRequestText(ByVal text As String) As Boolean
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(If(text, ""))
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(text, ""))
         If normalized = "" Then Return False
         If IsReceiptMovementReportRequestText(normalized) Then Return False
         If Not IsReceiptReportText(normalized) Then Return False
-        If SilaCanonicalTerms.ContainsAny(normalized, {"إيصالات", "ايصالات", "الإيصالات", "الايصالات", "سندات"}) Then Return False
+        If VelratoCanonicalTerms.ContainsAny(normalized, {"إيصالات", "ايصالات", "الإيصالات", "الايصالات", "سندات"}) Then Return False
         Dim reqClause = "(?:رقم|إيصال\s+رقم|ايصال\s+رقم|رقم\s+إيصال|رقم\s+ايصال)\s*[0-9]+"
         If Regex.IsMatch(normalized, reqClause, RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant) Then Return True
-        If SilaCanonicalTerms.ContainsAny(normalized, {"اطبع", "اطبيع", "طباعة", "اعرض", "ارسل"}) Then Return True
+        If VelratoCanonicalTerms.ContainsAny(normalized, {"اطبع", "اطبيع", "طباعة", "اعرض", "ارسل"}) Then Return True
         Return False
     End Function
 
     Public Shared Function IsReceiptDetailBatchRequestText(ByVal text As String) As Boolean
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(If(text, ""))
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(text, ""))
         If normalized = "" Then Return False
         If IsReceiptMovementReportRequestText(normalized) Then Return False
         If Not IsReceiptReportText(normalized) Then Return False
-        Return SilaCanonicalTerms.ContainsAny(normalized, {"اطبع إيصالات", "اطبع ايصالات", "كل الإيصالات", "كل الايصالات", "طباعة إيصالات", "طباعة ايصالات", "جميع إيصالات", "جميع ايصالات"})
+        Return VelratoCanonicalTerms.ContainsAny(normalized, {"اطبع إيصالات", "اطبع ايصالات", "كل الإيصالات", "كل الايصالات", "طباعة إيصالات", "طباعة ايصالات", "جميع إيصالات", "جميع ايصالات"})
     End Function
 
     Public Shared Function IsReceiptDetailPlan(ByVal plan As SilaQueryPlan) As Boolean
@@ -518,12 +518,12 @@ Public NotInheritable Class SilaBusinessRules
     End Function
 
     Public Shared Function IsReceiptMovementReportRequestText(ByVal text As String) As Boolean
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(If(text, ""))
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(text, ""))
         If normalized = "" Then Return False
-        Dim hasPrintIntent = SilaCanonicalTerms.ContainsAny(normalized, {"اطبع", "اطبيع", "طباعة", "طباعه", "اعرض", "ارسل"})
-        Dim hasCreateIntent = SilaCanonicalTerms.ContainsAny(normalized, {"انشئ", "أنشئ", "إنشاء", "انشاء", "سجل", "اعمل", "ادخل", "إدخال"})
+        Dim hasPrintIntent = VelratoCanonicalTerms.ContainsAny(normalized, {"اطبع", "اطبيع", "طباعة", "طباعه", "اعرض", "ارسل"})
+        Dim hasCreateIntent = VelratoCanonicalTerms.ContainsAny(normalized, {"انشئ", "أنشئ", "إنشاء", "انشاء", "سجل", "اعمل", "ادخل", "إدخال"})
         If hasPrintIntent OrElse hasCreateIntent Then Return False
-        If SilaCanonicalTerms.ContainsAny(normalized, {
+        If VelratoCanonicalTerms.ContainsAny(normalized, {
             U("064906330648062A06440Adf0637064304270007070704050601000D00"),
             U("0633067906310027064406440643064406410627072A00"),
             U("0633067906310027064406110648062A06510627063106590645062A0020064706270009069006660609020005010502060502050201020007000D020200060C000D02050202000B02070009000D020000060C00060606860626"),
@@ -539,15 +539,15 @@ Public NotInheritable Class SilaBusinessRules
             U("0633067906310027064604220020063906300649063A062200000DDE"),
             U("")
         }) Then Return True
-        If SilaCanonicalTerms.ContainsAny(normalized, {
+        If VelratoCanonicalTerms.ContainsAny(normalized, {
             "حركة إيصالات", "حركة ايصالات", "حركة الإيصالات",
             "تقرير حركة إيصالات", "تقرير حركة ايصالات", "تقرير حركة الإيصالات",
             "حركة إيصالات قبض", "حركة ايصالات قبض", "حركة إيصالات دفع", "حركة ايصالات دفع",
             "تقرير إيصالات قبض", "تقرير ايصالات قبض", "تقرير إيصالات دفع", "تقرير ايصالات دفع",
             "حركة سندات قبض", "حركة سندات دفع", "تقرير الإيصالات", "تقرير الايصالات"
         }) Then Return True
-        Dim hasReceiptWord = SilaCanonicalTerms.ContainsAny(normalized, {"إيصالات", "ايصالات", "الإيصالات", "الايصالات", "سندات"})
-        Dim hasFundType = SilaCanonicalTerms.ContainsAny(normalized, {"قبض", "دفع"})
+        Dim hasReceiptWord = VelratoCanonicalTerms.ContainsAny(normalized, {"إيصالات", "ايصالات", "الإيصالات", "الايصالات", "سندات"})
+        Dim hasFundType = VelratoCanonicalTerms.ContainsAny(normalized, {"قبض", "دفع"})
         If Not hasReceiptWord Then Return False
         Return hasFundType
     End Function
@@ -577,7 +577,7 @@ Public NotInheritable Class SilaBusinessRules
 
     Public Shared Function DetectInvoiceDocumentType(ByVal text As String, Optional ByRef ambiguousKind As String = "") As Integer?
         ambiguousKind = ""
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
         If normalized = "" Then Return Nothing
 
         Dim hasSalesWord = normalized.Contains("مبيعات") OrElse normalized.Contains("بيع")
@@ -689,20 +689,20 @@ Public NotInheritable Class SilaBusinessRules
     End Function
 
     Public Shared Function DetectInvoicePaymentType(ByVal text As String) As String
-        If SilaCanonicalTerms.ContainsAny(text, {"بطاقة", "كرت", "card"}) Then Return "card"
-        If SilaCanonicalTerms.ContainsAny(text, {"آجل", "اجل", "دين", "على الحساب"}) Then Return "credit"
-        If SilaCanonicalTerms.ContainsAny(text, {"نقد", "نقدي", "كاش", "cash"}) Then Return "cash"
+        If VelratoCanonicalTerms.ContainsAny(text, {"بطاقة", "كرت", "card"}) Then Return "card"
+        If VelratoCanonicalTerms.ContainsAny(text, {"آجل", "اجل", "دين", "على الحساب"}) Then Return "credit"
+        If VelratoCanonicalTerms.ContainsAny(text, {"نقد", "نقدي", "كاش", "cash"}) Then Return "cash"
         Return ""
     End Function
 
     Public Shared Function WantsInvoiceProfit(ByVal plan As SilaQueryPlan) As Boolean
         If plan Is Nothing Then Return False
-        Return SilaCanonicalTerms.ContainsAny(plan.UserText, {"ربح فاتورة", "أرباح", "ارباح", "ربحية", "profit"})
+        Return VelratoCanonicalTerms.ContainsAny(plan.UserText, {"ربح فاتورة", "أرباح", "ارباح", "ربحية", "profit"})
     End Function
 
     Public Shared Function DetectReceiptBookType(ByVal text As String) As String
-        If SilaCanonicalTerms.ContainsAny(text, {"قبض", "القبض"}) Then Return "receipt"
-        If SilaCanonicalTerms.ContainsAny(text, {"دفع", "صرف"}) Then Return "payment"
+        If VelratoCanonicalTerms.ContainsAny(text, {"قبض", "القبض"}) Then Return "receipt"
+        If VelratoCanonicalTerms.ContainsAny(text, {"دفع", "صرف"}) Then Return "payment"
         Return ""
     End Function
 
@@ -744,19 +744,19 @@ Public NotInheritable Class SilaBusinessRules
 
         Dim userText = If(plan.UserText, "")
         For Each entry In ItemRequestedFieldTerms
-            If SilaCanonicalTerms.ContainsAny(userText, entry.Value) AndAlso Not IsItemFieldTermUsedAsFilter(userText, entry.Value) AndAlso Not result.Contains(entry.Key) Then result.Add(entry.Key)
+            If VelratoCanonicalTerms.ContainsAny(userText, entry.Value) AndAlso Not IsItemFieldTermUsedAsFilter(userText, entry.Value) AndAlso Not result.Contains(entry.Key) Then result.Add(entry.Key)
         Next
 
         Return OrderItemFields(result)
     End Function
 
     Private Shared Function IsItemFieldTermUsedAsFilter(ByVal userText As String, ByVal aliases As IEnumerable(Of String)) As Boolean
-        Dim normalizedText = SilaCanonicalTerms.NormalizeArabic(If(userText, "")).ToLowerInvariant()
+        Dim normalizedText = VelratoCanonicalTerms.NormalizeArabic(If(userText, "")).ToLowerInvariant()
         If normalizedText = "" OrElse aliases Is Nothing Then Return False
 
         Dim comparisonTerms = "(?:هو|هي|يساوي)?\s*(?:أكبر\s+من|اكبر\s+من|أقل\s+من|اقل\s+من|يساوي|لا\s+يساوي|فوق|تحت|=|<>|>|<|>=|<=)"
         For Each [alias] In aliases
-            Dim normalizedAlias = SilaCanonicalTerms.NormalizeArabic([alias]).ToLowerInvariant()
+            Dim normalizedAlias = VelratoCanonicalTerms.NormalizeArabic([alias]).ToLowerInvariant()
             If normalizedAlias = "" Then Continue For
             If Regex.IsMatch(normalizedText, "(^|\s)" & Regex.Escape(normalizedAlias) & "\s*" & comparisonTerms, RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant) Then Return True
         Next
@@ -794,7 +794,7 @@ Public NotInheritable Class SilaBusinessRules
 
     Private Shared Function DetectExplicitItemProjectionFields(ByVal userText As String) As List(Of String)
         Dim result As New List(Of String)()
-        Dim normalized = SilaCanonicalTerms.NormalizeDigitsToWestern(If(userText, "")).Trim()
+        Dim normalized = VelratoCanonicalTerms.NormalizeDigitsToWestern(If(userText, "")).Trim()
         If normalized = "" Then Return result
 
         Dim clauses As New List(Of String)()
@@ -843,7 +843,7 @@ Public NotInheritable Class SilaBusinessRules
 
     Public Shared Function TryExtractExplicitItemColumnClause(ByVal userText As String, ByRef columnClause As String) As Boolean
         columnClause = ""
-        Dim normalized = SilaCanonicalTerms.NormalizeDigitsToWestern(If(userText, "")).Trim()
+        Dim normalized = VelratoCanonicalTerms.NormalizeDigitsToWestern(If(userText, "")).Trim()
         If normalized = "" Then Return False
 
         Dim explicitColumnPatterns = New String() {
@@ -861,7 +861,7 @@ Public NotInheritable Class SilaBusinessRules
     End Function
 
     Private Shared Function ExtractInlineItemProjectionClause(ByVal userText As String) As String
-        Dim normalized = SilaCanonicalTerms.NormalizeDigitsToWestern(If(userText, "")).Trim()
+        Dim normalized = VelratoCanonicalTerms.NormalizeDigitsToWestern(If(userText, "")).Trim()
         If normalized = "" Then Return ""
 
         Dim inlinePatterns = New String() {
@@ -935,7 +935,7 @@ Public NotInheritable Class SilaBusinessRules
             {"الاسم", "item_name"},
             {"اسم", "item_name"}
         }
-        Dim normalizedToken = SilaCanonicalTerms.NormalizeArabic(cleanedToken).ToLowerInvariant()
+        Dim normalizedToken = VelratoCanonicalTerms.NormalizeArabic(cleanedToken).ToLowerInvariant()
         If nameTerms.ContainsKey(normalizedToken) Then Return nameTerms(normalizedToken)
         Dim preferredFieldOrder = {
             "item_second_price",
@@ -956,8 +956,8 @@ Public NotInheritable Class SilaBusinessRules
             Dim aliases As String() = Nothing
             If ItemRequestedFieldTerms.TryGetValue(canonicalField, aliases) AndAlso aliases IsNot Nothing Then
                 For Each [alias] In aliases
-                    If SilaCanonicalTerms.ContainsAny(cleanedToken, {[alias]}) Then
-                        If Not String.Equals(canonicalField, "item_price", StringComparison.OrdinalIgnoreCase) OrElse Not (SilaCanonicalTerms.ContainsAny(cleanedToken, ItemRequestedFieldTerms("item_second_price")) OrElse SilaCanonicalTerms.ContainsAny(cleanedToken, ItemRequestedFieldTerms("item_third_price"))) Then
+                    If VelratoCanonicalTerms.ContainsAny(cleanedToken, {[alias]}) Then
+                        If Not String.Equals(canonicalField, "item_price", StringComparison.OrdinalIgnoreCase) OrElse Not (VelratoCanonicalTerms.ContainsAny(cleanedToken, ItemRequestedFieldTerms("item_second_price")) OrElse VelratoCanonicalTerms.ContainsAny(cleanedToken, ItemRequestedFieldTerms("item_third_price"))) Then
                             Return canonicalField
                         End If
                     End If
@@ -972,8 +972,8 @@ Public NotInheritable Class SilaBusinessRules
         Dim aliases As String() = Nothing
         If Not ItemRequestedFieldTerms.TryGetValue(canonicalField, aliases) OrElse aliases Is Nothing Then Return
         For Each [alias] In aliases
-            If SilaCanonicalTerms.ContainsAny(segment, {[alias]}) Then
-                If Not String.Equals(canonicalField, "item_price", StringComparison.OrdinalIgnoreCase) OrElse Not (SilaCanonicalTerms.ContainsAny(segment, ItemRequestedFieldTerms("item_second_price")) OrElse SilaCanonicalTerms.ContainsAny(segment, ItemRequestedFieldTerms("item_third_price"))) Then
+            If VelratoCanonicalTerms.ContainsAny(segment, {[alias]}) Then
+                If Not String.Equals(canonicalField, "item_price", StringComparison.OrdinalIgnoreCase) OrElse Not (VelratoCanonicalTerms.ContainsAny(segment, ItemRequestedFieldTerms("item_second_price")) OrElse VelratoCanonicalTerms.ContainsAny(segment, ItemRequestedFieldTerms("item_third_price"))) Then
                     result.Add(canonicalField)
                     Return
                 End If
@@ -982,12 +982,12 @@ Public NotInheritable Class SilaBusinessRules
     End Sub
     Private Shared Function IsOnlyItemNamesRequest(ByVal plan As SilaQueryPlan) As Boolean
         If Not IsExplicitOnlyProjectionRequest(plan) Then Return False
-        Return SilaCanonicalTerms.ContainsAny(If(plan.UserText, ""), {"أسماء الأصناف", "اسماء الاصناف", "اسم الصنف", "الأسماء فقط", "الاسم فقط"})
+        Return VelratoCanonicalTerms.ContainsAny(If(plan.UserText, ""), {"أسماء الأصناف", "اسماء الاصناف", "اسم الصنف", "الأسماء فقط", "الاسم فقط"})
     End Function
 
     Public Shared Function IsExplicitOnlyProjectionRequest(ByVal plan As SilaQueryPlan) As Boolean
         If plan Is Nothing Then Return False
-        Return SilaCanonicalTerms.ContainsAny(plan.UserText, {"فقط", "بس", "only"})
+        Return VelratoCanonicalTerms.ContainsAny(plan.UserText, {"فقط", "بس", "only"})
     End Function
 
     Public Shared Function GetRequestedAccountFields(ByVal plan As SilaQueryPlan) As List(Of String)
@@ -1003,7 +1003,7 @@ Public NotInheritable Class SilaBusinessRules
                     If normalizedField = "customer_code" OrElse normalizedField = "customer_address" Then AddRequestedField(result, normalizedField)
                 Next
             End If
-            If SilaCanonicalTerms.ContainsAny(userText, {"جوال", "موبايل", "هاتف محمول"}) Then
+            If VelratoCanonicalTerms.ContainsAny(userText, {"جوال", "موبايل", "هاتف محمول"}) Then
                 AddRequestedField(result, "customer_mobile")
             Else
                 AddRequestedField(result, "customer_phone")
@@ -1020,12 +1020,12 @@ Public NotInheritable Class SilaBusinessRules
 
         For Each entry In AccountRequestedFieldTerms
             If String.Equals(entry.Key, "debit", StringComparison.OrdinalIgnoreCase) AndAlso IsCustomerDebtorReport(plan) AndAlso IsDebtorIntent(plan) AndAlso Not IsExplicitDebitProjectionIntent(userText) Then Continue For
-            If SilaCanonicalTerms.ContainsAny(userText, entry.Value) AndAlso Not result.Contains(entry.Key) Then result.Add(entry.Key)
+            If VelratoCanonicalTerms.ContainsAny(userText, entry.Value) AndAlso Not result.Contains(entry.Key) Then result.Add(entry.Key)
         Next
 
         If IsCustomerContactIntent(plan) Then
             AddRequestedField(result, "customer_name")
-            If SilaCanonicalTerms.ContainsAny(userText, {"جوال", "موبايل", "هاتف محمول"}) Then
+            If VelratoCanonicalTerms.ContainsAny(userText, {"جوال", "موبايل", "هاتف محمول"}) Then
                 AddRequestedField(result, "customer_mobile")
             Else
                 AddRequestedField(result, "customer_phone")
@@ -1074,12 +1074,12 @@ Public NotInheritable Class SilaBusinessRules
     End Function
 
     Public Shared Function NormalizeItemFieldName(ByVal value As String) As String
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant()
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant()
         If normalized = "" Then Return ""
         For Each entry In ItemRequestedFieldTerms
             If normalized = entry.Key AndAlso SilaSchemaCatalog.IsSupportedCanonicalField(entry.Key) Then Return entry.Key
             For Each [alias] In entry.Value
-                If normalized = SilaCanonicalTerms.NormalizeArabic([alias]).ToLowerInvariant() AndAlso SilaSchemaCatalog.IsSupportedCanonicalField(entry.Key) Then
+                If normalized = VelratoCanonicalTerms.NormalizeArabic([alias]).ToLowerInvariant() AndAlso SilaSchemaCatalog.IsSupportedCanonicalField(entry.Key) Then
                     Return entry.Key
                 End If
             Next
@@ -1088,7 +1088,7 @@ Public NotInheritable Class SilaBusinessRules
     End Function
 
     Public Shared Function NormalizeAccountFieldName(ByVal value As String) As String
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant()
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant()
         If normalized = "" Then Return ""
 
         Select Case normalized
@@ -1103,7 +1103,7 @@ Public NotInheritable Class SilaBusinessRules
                 Return entry.Key
             End If
             For Each [alias] In entry.Value
-                If normalized = SilaCanonicalTerms.NormalizeArabic([alias]).ToLowerInvariant() AndAlso SilaSchemaCatalog.IsSupportedCanonicalField(entry.Key) Then
+                If normalized = VelratoCanonicalTerms.NormalizeArabic([alias]).ToLowerInvariant() AndAlso SilaSchemaCatalog.IsSupportedCanonicalField(entry.Key) Then
                     Return entry.Key
                 End If
             Next
@@ -1130,22 +1130,22 @@ Public NotInheritable Class SilaBusinessRules
         Dim userText = If(plan.UserText, "")
         Dim customerTerms = New String() {"عميل", "عملاء", "العملاء", "حساب", "زبون"}
         Dim contactTerms = New String() {"هاتف", "هاتفه", "جوال", "موبايل", "تليفون", "رقم الهاتف", "رقم الجوال", "أرقام تواصل", "ارقام تواصل"}
-        Return SilaCanonicalTerms.ContainsAny(userText, customerTerms) AndAlso SilaCanonicalTerms.ContainsAny(userText, contactTerms)
+        Return VelratoCanonicalTerms.ContainsAny(userText, customerTerms) AndAlso VelratoCanonicalTerms.ContainsAny(userText, contactTerms)
     End Function
 
     Public Shared Function IsAccountGroupReportIntent(ByVal plan As SilaQueryPlan) As Boolean
         If plan Is Nothing Then Return False
         If String.Equals(If(plan.Measure, ""), "account_group_balance_report", StringComparison.OrdinalIgnoreCase) Then Return True
         If DetectAccountGroupScopeValue(plan.UserText) = "" Then Return False
-        Return SilaCanonicalTerms.ContainsAny(plan.UserText, {"تقرير", "رصيد", "أرصدة", "ارصدة", "حسب مجموعة", "حسب نوع"})
+        Return VelratoCanonicalTerms.ContainsAny(plan.UserText, {"تقرير", "رصيد", "أرصدة", "ارصدة", "حسب مجموعة", "حسب نوع"})
     End Function
 
     Public Shared Function DetectAccountGroupScopeValue(ByVal userText As String) As String
-        If SilaCanonicalTerms.ContainsAny(userText, {"العملاء المدينون", "المدينون", "مدينون", "مدين"}) Then Return "العملاء المدينون"
-        If SilaCanonicalTerms.ContainsAny(userText, {"العملاء الدائنون", "الدائنون", "دائنون"}) Then Return "العملاء الدائنون"
-        If SilaCanonicalTerms.ContainsAny(userText, {"الموردون", "الموردين", "موردين"}) Then Return "الموردون"
-        If SilaCanonicalTerms.ContainsAny(userText, {"المصروفات", "المصاريف"}) Then Return "المصروفات"
-        If SilaCanonicalTerms.ContainsAny(userText, {"الإيرادات", "الايرادات", "الإيراد", "الايراد", "دخل"}) Then Return "الإيرادات"
+        If VelratoCanonicalTerms.ContainsAny(userText, {"العملاء المدينون", "المدينون", "مدينون", "مدين"}) Then Return "العملاء المدينون"
+        If VelratoCanonicalTerms.ContainsAny(userText, {"العملاء الدائنون", "الدائنون", "دائنون"}) Then Return "العملاء الدائنون"
+        If VelratoCanonicalTerms.ContainsAny(userText, {"الموردون", "الموردين", "موردين"}) Then Return "الموردون"
+        If VelratoCanonicalTerms.ContainsAny(userText, {"المصروفات", "المصاريف"}) Then Return "المصروفات"
+        If VelratoCanonicalTerms.ContainsAny(userText, {"الإيرادات", "الايرادات", "الإيراد", "الايراد", "دخل"}) Then Return "الإيرادات"
         Return ""
     End Function
 
@@ -1169,7 +1169,7 @@ Public NotInheritable Class SilaBusinessRules
 
         AddDistinctSearchTerm(result, baseValue)
 
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(baseValue).ToLowerInvariant()
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(baseValue).ToLowerInvariant()
         normalized = Regex.Replace(normalized, "\s+", " ").Trim()
         Dim compact = normalized.Replace(" ", "")
 
@@ -1190,19 +1190,19 @@ Public NotInheritable Class SilaBusinessRules
         Dim clean = (If(value, "")).Trim()
         If clean = "" Then Return
         For Each existingItem In items
-            If String.Equals(existingItem, clean, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(SilaCanonicalTerms.NormalizeArabic(existingItem), SilaCanonicalTerms.NormalizeArabic(clean), StringComparison.OrdinalIgnoreCase) Then Return
+            If String.Equals(existingItem, clean, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(VelratoCanonicalTerms.NormalizeArabic(existingItem), VelratoCanonicalTerms.NormalizeArabic(clean), StringComparison.OrdinalIgnoreCase) Then Return
         Next
         items.Add(clean)
     End Sub
 
     Public Shared Function DetectItemNumericFilters(ByVal userText As String) As List(Of VelratoPlanFilter)
         Dim result As New List(Of VelratoPlanFilter)()
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(userText).ToLowerInvariant()
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(userText).ToLowerInvariant()
         If normalized = "" Then Return result
 
         For Each entry In ItemNumericFilterTerms
             For Each [alias] In entry.Value
-                Dim normalizedAlias = SilaCanonicalTerms.NormalizeArabic([alias]).ToLowerInvariant()
+                Dim normalizedAlias = VelratoCanonicalTerms.NormalizeArabic([alias]).ToLowerInvariant()
                 If normalizedAlias = "" Then Continue For
                 Dim index As Integer = 0
                 Do
@@ -1225,12 +1225,12 @@ Public NotInheritable Class SilaBusinessRules
 
     Public Shared Function DetectAccountNumericFilters(ByVal userText As String) As List(Of VelratoPlanFilter)
         Dim result As New List(Of VelratoPlanFilter)()
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(userText).ToLowerInvariant()
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(userText).ToLowerInvariant()
         If normalized = "" Then Return result
 
         For Each entry In AccountNumericFilterTerms
             For Each [alias] In entry.Value
-                Dim normalizedAlias = SilaCanonicalTerms.NormalizeArabic([alias]).ToLowerInvariant()
+                Dim normalizedAlias = VelratoCanonicalTerms.NormalizeArabic([alias]).ToLowerInvariant()
                 If normalizedAlias = "" Then Continue For
                 Dim index As Integer = 0
                 Do
@@ -1275,7 +1275,7 @@ Public NotInheritable Class SilaBusinessRules
                 End If
             Next
         End If
-        Return SilaCanonicalTerms.IsExplicitCostRequest(plan.UserText)
+        Return VelratoCanonicalTerms.IsExplicitCostRequest(plan.UserText)
     End Function
 
     Public Shared Function IsDebtorIntent(ByVal plan As SilaQueryPlan) As Boolean
@@ -1288,12 +1288,12 @@ Public NotInheritable Class SilaBusinessRules
                    String.Equals((If(planFilter.Value, "")).Trim(), "0", StringComparison.OrdinalIgnoreCase) Then Return True
             Next
         End If
-        Return SilaCanonicalTerms.ContainsAny(plan.UserText, DebtorTerms)
+        Return VelratoCanonicalTerms.ContainsAny(plan.UserText, DebtorTerms)
     End Function
 
     Public Shared Function IsAccountRankingIntent(ByVal plan As SilaQueryPlan) As Boolean
         If plan Is Nothing Then Return False
-        Return SilaCanonicalTerms.ContainsAny(plan.UserText, AccountRankingTerms)
+        Return VelratoCanonicalTerms.ContainsAny(plan.UserText, AccountRankingTerms)
     End Function
 
     Public Shared Function IsAccountCountAggregateIntent(ByVal plan As SilaQueryPlan) As Boolean
@@ -1301,13 +1301,13 @@ Public NotInheritable Class SilaBusinessRules
         If IsAccountTotalAggregateIntent(plan) Then Return False
         Dim action = (If(plan.Action, "")).Trim().ToLowerInvariant()
         If (If(plan.Measure, "")).Trim().ToLowerInvariant() = "debtor_customers_count" OrElse action = "count" Then Return True
-        Return SilaCanonicalTerms.ContainsAny(plan.UserText, AccountCountTerms)
+        Return VelratoCanonicalTerms.ContainsAny(plan.UserText, AccountCountTerms)
     End Function
 
     Public Shared Function IsAccountTotalAggregateIntent(ByVal plan As SilaQueryPlan) As Boolean
         If plan Is Nothing Then Return False
         If (If(plan.Measure, "")).Trim().ToLowerInvariant() = "debtor_customers_total_balance" Then Return True
-        Return SilaCanonicalTerms.ContainsAny(plan.UserText, AccountTotalTerms)
+        Return VelratoCanonicalTerms.ContainsAny(plan.UserText, AccountTotalTerms)
     End Function
 
     Public Shared Function IsCustomerDebtorReport(ByVal plan As SilaQueryPlan) As Boolean
@@ -1318,7 +1318,7 @@ Public NotInheritable Class SilaBusinessRules
     End Function
 
     Public Shared Function IsExplicitDebitProjectionIntent(ByVal userText As String) As Boolean
-        Return SilaCanonicalTerms.ContainsAny(userText, {"مدين عليه", "المدين عليه", "مدين فقط", "عمود مدين", "debit"})
+        Return VelratoCanonicalTerms.ContainsAny(userText, {"مدين عليه", "المدين عليه", "مدين فقط", "عمود مدين", "debit"})
     End Function
 
     Public Shared Function IsCreditorIntent(ByVal plan As SilaQueryPlan) As Boolean
@@ -1331,11 +1331,11 @@ Public NotInheritable Class SilaBusinessRules
                    String.Equals((If(planFilter.Value, "")).Trim(), "0", StringComparison.OrdinalIgnoreCase) Then Return True
             Next
         End If
-        Return SilaCanonicalTerms.ContainsAny(plan.UserText, CreditorTerms)
+        Return VelratoCanonicalTerms.ContainsAny(plan.UserText, CreditorTerms)
     End Function
 
     Public Shared Function IsLikelyBarcodeValue(ByVal value As String) As Boolean
-        Dim candidate = SilaCanonicalTerms.NormalizeDigitsToWestern(If(value, "")).Trim()
+        Dim candidate = VelratoCanonicalTerms.NormalizeDigitsToWestern(If(value, "")).Trim()
         If String.IsNullOrWhiteSpace(candidate) Then
             Return False
         End If
@@ -1463,7 +1463,7 @@ Public NotInheritable Class SilaBusinessRules
         operatorValue = ""
         value = ""
         valueTo = ""
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(tail).ToLowerInvariant()
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(tail).ToLowerInvariant()
         If normalized = "" Then Return False
 
         If normalized.StartsWith("بين ", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(normalized, "بين", StringComparison.OrdinalIgnoreCase) Then
@@ -1505,7 +1505,7 @@ Public NotInheritable Class SilaBusinessRules
             If normalized.StartsWith(operatorText, StringComparison.OrdinalIgnoreCase) Then
                 Dim remainder = normalized.Substring(operatorText.Length).Trim()
                 Dim numericValue As Decimal = 0
-                If Not SilaCanonicalTerms.TryExtractLeadingNumber(remainder, numericValue) Then
+                If Not VelratoCanonicalTerms.TryExtractLeadingNumber(remainder, numericValue) Then
                     If remainder.StartsWith("صفر", StringComparison.OrdinalIgnoreCase) OrElse remainder.StartsWith("zero", StringComparison.OrdinalIgnoreCase) Then
                         numericValue = 0
                     Else

@@ -128,7 +128,7 @@ Public NotInheritable Class SilaCalbeRoProvider
         ' caller directly instead of being converted to provider exceptions. The same holds for
         ' any exception thrown by SilaWhatsAppE164.Normalize on the next line.
         If String.IsNullOrWhiteSpace(request.Name) Then Throw New ArgumentException("Session name is required.", NameOf(request))
-        Dim normalizedPhone = SilaWhatsAppE164.Normalize(request.PhoneNumber)
+        Dim normalizedPhone = VelratoWhatsAppE164.Normalize(request.PhoneNumber)
         ' Builds a copy so the caller's request is left unchanged and the gateway sees the trimmed
         ' name and normalized phone.
         Dim normalizedRequest As New VelratoWhatsAppSessionCreateRequest With {
@@ -321,7 +321,7 @@ Public NotInheritable Class SilaCalbeRoProvider
                                       recipientE164 As String,
                                       cancellationToken As System.Threading.CancellationToken) As System.Threading.Tasks.Task(Of SilaWhatsAppPhoneVerificationResult) _
         Implements ISilaWhatsAppPhoneVerificationProvider.IsOnWhatsAppAsync
-        Dim normalizedRecipient = SilaWhatsAppE164.Normalize(recipientE164)
+        Dim normalizedRecipient = VelratoWhatsAppE164.Normalize(recipientE164)
         Return ExecuteProviderAsync(Async Function() As Task(Of SilaWhatsAppPhoneVerificationResult)
                                         Dim sessionId = Await ResolveSessionIdAsync(sessionApiKey, cancellationToken).ConfigureAwait(False)
                                         Dim credential As String = Nothing
@@ -416,7 +416,7 @@ Public NotInheritable Class SilaCalbeRoProvider
                                    cancellationToken As System.Threading.CancellationToken) As System.Threading.Tasks.Task(Of SilaWhatsAppSendResult)
         If request Is Nothing Then Throw New ArgumentNullException(NameOf(request))
         ' The recipient is normalized before the wrapper, so an invalid recipient throws directly.
-        Dim recipientJid = SilaWhatsAppE164.Normalize(request.Recipient)
+        Dim recipientJid = VelratoWhatsAppE164.Normalize(request.Recipient)
         Return ExecuteProviderAsync(Async Function() As Task(Of SilaWhatsAppSendResult)
                                         Dim sessionId = Await ResolveSessionIdAsync(sessionApiKey, cancellationToken).ConfigureAwait(False)
                                         Dim record As SilaMicroVisionMessageRecord
@@ -548,7 +548,7 @@ Public NotInheritable Class SilaCalbeRoProvider
     Private Shared Function SafePhoneOrFallback(value As String, fallback As String) As String
         If String.IsNullOrWhiteSpace(value) Then Return If(fallback, String.Empty)
         Try
-            Return SilaWhatsAppE164.Normalize(value)
+            Return VelratoWhatsAppE164.Normalize(value)
         Catch
             Return If(fallback, String.Empty)
         End Try
@@ -576,7 +576,7 @@ Public NotInheritable Class SilaCalbeRoProvider
         ' Send operations are handed entirely to FromException. They skip the runtime mapping and
         ' retry classification below.
         If fallbackCode.StartsWith("WA_SEND_", StringComparison.Ordinal) Then
-            Return SilaWhatsAppFailureDiagnostics.FromException(ex, fallbackCode, fallbackMessage)
+            Return VelratoWhatsAppFailureDiagnostics.FromException(ex, fallbackCode, fallbackMessage)
         End If
         Dim diagnosticCode = fallbackCode
         Dim userMessage = fallbackMessage
@@ -602,7 +602,7 @@ Public NotInheritable Class SilaCalbeRoProvider
         ' A retry-after hint is computed only while the code is still the fallback. More specific
         ' codes, whether mapped above or taken from the message, carry no retry hint.
         If String.Equals(diagnosticCode, fallbackCode, StringComparison.Ordinal) Then
-            retryAfterSeconds = SilaWhatsAppFailureDiagnostics.ClassifySessionFailure(
+            retryAfterSeconds = VelratoWhatsAppFailureDiagnostics.ClassifySessionFailure(
                 ex, diagnosticCode, userMessage)
         End If
         Return New VelratoWhatsAppProviderException(diagnosticCode, userMessage, retryAfterSeconds,

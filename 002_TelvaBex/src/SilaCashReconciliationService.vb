@@ -45,7 +45,7 @@ Public NotInheritable Class SilaCashReconciliationService
             Return True
         End If
 
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(text).ToLowerInvariant()
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(text).ToLowerInvariant()
         If Not LooksLikeCashReconciliation(normalized) Then Return False
         ' Two gates: the topic check decides whether this service answers at all. Without an
         ' action word such as a journal or settlement term, it only asks the user to confirm
@@ -109,7 +109,7 @@ Public NotInheritable Class SilaCashReconciliationService
         If action = "cash_choose_parent" Then
             Dim parentOptions = BuildParentOptions(SilaAccountEntryService.FindSuggestedParents(logContext))
             Dim parentSession = SaveDraftSession(chatId, draft, PendingParentAccount, parentOptions)
-            Dim parentPicker = SilaTelegramInlinePicker.BuildPicker(parentSession.SessionId, PendingParentAccount, parentOptions, logContext)
+            Dim parentPicker = VelratoTelegramInlinePicker.BuildPicker(parentSession.SessionId, PendingParentAccount, parentOptions, logContext)
             Return SilaProcessResult.CreateNeedUserPick("اختر الحساب الأب لإنشاء حساب عجز وفائض الخزينة:", parentPicker, parentSession)
         End If
 
@@ -298,7 +298,7 @@ Public NotInheritable Class SilaCashReconciliationService
                     If cashOptions.Count = 0 Then
                         Return SilaProcessResult.CreateSuccess("لم أجد خزينة تحليلية مطابقة لـ «" & line.CashAccountText & "». اكتب اسم الخزينة الصحيح.", "", 0, "", "", "", "", "application/pdf")
                     End If
-                    Dim cashPicker = SilaTelegramInlinePicker.BuildPicker(cashSession.SessionId, PendingCashAccount, cashOptions, logContext)
+                    Dim cashPicker = VelratoTelegramInlinePicker.BuildPicker(cashSession.SessionId, PendingCashAccount, cashOptions, logContext)
                     Return SilaProcessResult.CreateNeedUserPick("اختر الخزينة:", cashPicker, cashSession)
                 End If
             End If
@@ -347,7 +347,7 @@ Public NotInheritable Class SilaCashReconciliationService
             ElseIf adjustmentAccounts.Count > 1 Then
                 Dim adjustmentOptions = BuildAdjustmentOptions(adjustmentAccounts, logContext)
                 Dim adjustmentSession = SaveDraftSession(chatId, draft, PendingAdjustmentAccount, adjustmentOptions)
-                Dim adjustmentPicker = SilaTelegramInlinePicker.BuildPicker(adjustmentSession.SessionId, PendingAdjustmentAccount, adjustmentOptions, logContext)
+                Dim adjustmentPicker = VelratoTelegramInlinePicker.BuildPicker(adjustmentSession.SessionId, PendingAdjustmentAccount, adjustmentOptions, logContext)
                 Return SilaProcessResult.CreateNeedUserPick("اختر حساب عجز وفائض الخزينة:", adjustmentPicker, adjustmentSession)
             Else
                 ' No adjustment account exists at all, so the flow offers to create one.
@@ -356,7 +356,7 @@ Public NotInheritable Class SilaCashReconciliationService
         End If
 
         Dim journalDraft = BuildJournalDraftFromReconciliation(chatId, draft)
-        Return SilaJournalEntryService.StartAdvisorDraft(chatId, journalDraft, BuildComparisonAndJournalMessage(draft), False, logContext)
+        Return VelratoJournalEntryService.StartAdvisorDraft(chatId, journalDraft, BuildComparisonAndJournalMessage(draft), False, logContext)
     End Function
 
     Private Shared Function BuildDraft(chatId As Long,
@@ -591,7 +591,7 @@ Public NotInheritable Class SilaCashReconciliationService
 
         Dim parentOptions = BuildParentOptions(parents)
         Dim parentSession = SaveDraftSession(chatId, draft, PendingParentAccount, parentOptions)
-        Dim parentPicker = SilaTelegramInlinePicker.BuildPicker(parentSession.SessionId, PendingParentAccount, parentOptions, logContext)
+        Dim parentPicker = VelratoTelegramInlinePicker.BuildPicker(parentSession.SessionId, PendingParentAccount, parentOptions, logContext)
         Return SilaProcessResult.CreateNeedUserPick("اختر الحساب الأب لإنشاء حساب عجز وفائض الخزينة:", parentPicker, parentSession)
     End Function
 
@@ -603,7 +603,7 @@ Public NotInheritable Class SilaCashReconciliationService
                                                 logContext As SilaAiLogContext) As SilaProcessResult
         Dim parentOptions = BuildParentOptions(SilaAccountEntryService.FindSuggestedParents(logContext))
         Dim parentSession = SaveDraftSession(chatId, draft, PendingParentAccount, parentOptions)
-        Dim parentPicker = SilaTelegramInlinePicker.BuildPicker(parentSession.SessionId, PendingParentAccount, parentOptions, logContext)
+        Dim parentPicker = VelratoTelegramInlinePicker.BuildPicker(parentSession.SessionId, PendingParentAccount, parentOptions, logContext)
         Return SilaProcessResult.CreateNeedUserPick("اختر الحساب الأب لإنشاء حساب عجز وفائض الخزينة:", parentPicker, parentSession)
     End Function
 
@@ -615,17 +615,17 @@ Public NotInheritable Class SilaCashReconciliationService
         Dim session = SaveDraftSession(chatId, draft, PendingAccountCreateConfirm, Nothing)
         Dim buttonsList As New List(Of InlineKeyboardButton())
         buttonsList.Add(New InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton("تأكيد إنشاء الحساب",
+            VelratoTelegramInlinePicker.BuildCallbackButton("تأكيد إنشاء الحساب",
                                                          "cash_create_account|" & session.SessionId & "|" & PendingAccountCreateConfirm & "|0",
                                                          logContext)
         })
         buttonsList.Add(New InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton("اختيار حساب أب آخر",
+            VelratoTelegramInlinePicker.BuildCallbackButton("اختيار حساب أب آخر",
                                                          "cash_choose_parent|" & session.SessionId & "|" & PendingAccountCreateConfirm & "|0",
                                                          logContext)
         })
         buttonsList.Add(New InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton("إلغاء",
+            VelratoTelegramInlinePicker.BuildCallbackButton("إلغاء",
                                                          "cash_cancel|" & session.SessionId & "|" & PendingAccountCreateConfirm & "|0",
                                                          logContext)
         })
@@ -893,16 +893,16 @@ Public NotInheritable Class SilaCashReconciliationService
     Private Shared Function IsStrongSingleAccountMatch(term As String,
                                                        matches As List(Of SilaJournalAccountInfo)) As Boolean
         If matches Is Nothing OrElse matches.Count = 0 Then Return False
-        Dim normalizedTerm = SilaCanonicalTerms.NormalizeArabic(If(term, "")).Trim()
+        Dim normalizedTerm = VelratoCanonicalTerms.NormalizeArabic(If(term, "")).Trim()
         If normalizedTerm = "" Then Return False
-        Dim candidateName = SilaCanonicalTerms.NormalizeArabic(matches(0).TreeName)
-        Dim candidateCode = SilaCanonicalTerms.NormalizeArabic(matches(0).TreeNum)
+        Dim candidateName = VelratoCanonicalTerms.NormalizeArabic(matches(0).TreeName)
+        Dim candidateCode = VelratoCanonicalTerms.NormalizeArabic(matches(0).TreeNum)
         Return candidateName = normalizedTerm OrElse candidateCode = normalizedTerm
     End Function
 
     Private Shared Function IsStrongAdjustmentAccountMatch(matches As List(Of SilaJournalAccountInfo)) As Boolean
         If matches Is Nothing OrElse matches.Count = 0 Then Return False
-        Return SilaCanonicalTerms.NormalizeArabic(matches(0).TreeName) = SilaCanonicalTerms.NormalizeArabic("عجز وفائض الخزينة") OrElse matches.Count = 1
+        Return VelratoCanonicalTerms.NormalizeArabic(matches(0).TreeName) = VelratoCanonicalTerms.NormalizeArabic("عجز وفائض الخزينة") OrElse matches.Count = 1
     End Function
 
     Private Shared Function LooksLikeCashReconciliation(normalizedText As String) As Boolean
@@ -972,13 +972,13 @@ Public NotInheritable Class SilaCashReconciliationService
     ''' normalization.
     ''' </summary>
     Private Shared Function SameText(first As String, second As String) As Boolean
-        Return String.Equals(SilaCanonicalTerms.NormalizeArabic(If(first, "")).Trim(),
-                             SilaCanonicalTerms.NormalizeArabic(If(second, "")).Trim(),
+        Return String.Equals(VelratoCanonicalTerms.NormalizeArabic(If(first, "")).Trim(),
+                             VelratoCanonicalTerms.NormalizeArabic(If(second, "")).Trim(),
                              StringComparison.OrdinalIgnoreCase)
     End Function
 
     Private Shared Function IsCancelText(value As String) As Boolean
-        Dim text = SilaCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant()
+        Dim text = VelratoCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant()
         ' Matching is by substring, so any reply containing a cancel word ends the draft.
         Return text.Contains("الغاء") OrElse text.Contains("إلغاء") OrElse text.Contains("cancel")
     End Function

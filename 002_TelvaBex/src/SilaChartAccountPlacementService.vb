@@ -416,7 +416,7 @@ Public NotInheritable Class SilaChartAccountPlacementService
     Private Shared Function Normalize(value As String) As String
         ' Null-safe through the concatenation with "". The alef forms become bare alef and taa
         ' marbuta becomes haa, so both spellings compare equal.
-        Return SilaCanonicalTerms.NormalizeArabic(value & "").ToLowerInvariant().Replace("أ", "ا").Replace("إ", "ا").Replace("آ", "ا").Replace("ة", "ه").Trim()
+        Return VelratoCanonicalTerms.NormalizeArabic(value & "").ToLowerInvariant().Replace("أ", "ا").Replace("إ", "ا").Replace("آ", "ا").Replace("ة", "ه").Trim()
     End Function
 
     Private Shared Function NormalizePath(value As String) As String

@@ -35,8 +35,8 @@ Friend NotInheritable Class SilaCloudBrokerRelayTransport
         End If
         ' The credential sink is created only when a key store is supplied; otherwise the
         ' provider gets Nothing.
-        Return New SilaCloudBrokerWhatsAppProvider(transport, httpClient, phoneLookup, Nothing, Nothing, New SilaCloudBrokerCooldownFile(cooldownPath),
-                                                   If(keyStore Is Nothing, Nothing, New SilaWhatsAppKeyStoreCredentialSink(keyStore)))
+        Return New VelratoCloudBrokerWhatsAppProvider(transport, httpClient, phoneLookup, Nothing, Nothing, New SilaCloudBrokerCooldownFile(cooldownPath),
+                                                   If(keyStore Is Nothing, Nothing, New VelratoWhatsAppKeyStoreCredentialSink(keyStore)))
     End Function
 
     Public Function SendAsync(ByVal method As HttpMethod, ByVal route As String,

@@ -14,9 +14,9 @@ Partial Public NotInheritable Class SilaCloudRuntime
             codeHash = Convert.ToBase64String(sha.ComputeHash(Encoding.UTF8.GetBytes(If(code, "").Trim())))
         End Using
         Dim binding = CopyBinding(_binding)
-        If binding.DeviceActivationRequests Is Nothing Then binding.DeviceActivationRequests = New Dictionary(Of String, SilaCloudDeviceActivationPending)
+        If binding.DeviceActivationRequests Is Nothing Then binding.DeviceActivationRequests = New Dictionary(Of String, VelratoCloudDeviceActivationPending)
         Dim companyKey = companyId.ToString("D")
-        Dim pending As SilaCloudDeviceActivationPending = Nothing
+        Dim pending As VelratoCloudDeviceActivationPending = Nothing
         Dim hasPending = binding.DeviceActivationRequests.TryGetValue(companyKey, pending)
         ' A different code may replace the saved request only when that request allows a corrected
         ' code; otherwise the user must retry with the same code.
@@ -27,16 +27,16 @@ Partial Public NotInheritable Class SilaCloudRuntime
         ' The new request is saved before any network call, so an interrupted activation can be
         ' resumed with the same RequestId.
         If Not hasPending Then
-            pending = New SilaCloudDeviceActivationPending With {.RequestId = Guid.NewGuid(), .CodeHash = codeHash}
+            pending = New VelratoCloudDeviceActivationPending With {.RequestId = Guid.NewGuid(), .CodeHash = codeHash}
             binding.DeviceActivationRequests(companyKey) = pending
             Store.Save(binding)
             _binding = binding
         End If
         Dim path = $"v1/companies/{companyId}/device-activation"
-        Dim receipt As SilaCloudDeviceActivationReceipt = Nothing
+        Dim receipt As VelratoCloudDeviceActivationReceipt = Nothing
         If hasPending Then
             Try
-                receipt = Await RequestAsync(Of SilaCloudDeviceActivationReceipt)(
+                receipt = Await RequestAsync(Of VelratoCloudDeviceActivationReceipt)(
                     HttpMethod.Get, path & "/" & pending.RequestId.ToString(), Nothing, cancellation)
             Catch caught As SilaCloudRequestException When caught.StatusCode = 404
             End Try
@@ -44,7 +44,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
         ' Aborts if the mode changed or scoped device access was turned off during the lookup,
         ' before any POST is sent.
         If modeGeneration <> _modeGeneration OrElse Not UsesScopedDeviceAccess Then Throw New OperationCanceledException()
-        If receipt Is Nothing OrElse receipt.AllowsExplicitSameRequestRetry Then receipt = Await RequestAsync(Of SilaCloudDeviceActivationReceipt)(
+        If receipt Is Nothing OrElse receipt.AllowsExplicitSameRequestRetry Then receipt = Await RequestAsync(Of VelratoCloudDeviceActivationReceipt)(
             HttpMethod.Post, path, New With {pending.RequestId, .ActivationCode = If(code, "").Trim(), .Password = password}, cancellation)
         ' Checked again after the POST so a stale result is never written into the binding.
         If modeGeneration <> _modeGeneration OrElse Not UsesScopedDeviceAccess Then Throw New OperationCanceledException()

@@ -154,9 +154,9 @@ Partial Public NotInheritable Class SilaCloudRuntime
         version = Interlocked.Increment(_scopeVersion)
         scopedTenant = Profile.TenantId
         Dim requestWatch As Stopwatch = Stopwatch.StartNew()
-        Dim access As SilaCloudDeviceAccess
+        Dim access As VelratoCloudDeviceAccess
         Try
-            access = Await RequestAsync(Of SilaCloudDeviceAccess)(
+            access = Await RequestAsync(Of VelratoCloudDeviceAccess)(
                 HttpMethod.Post,
                 $"v1/companies/{sintonizedCompany.CompanyId}/device-access",
                 Nothing,

@@ -73,8 +73,8 @@ Partial Public NotInheritable Class SilaCloudRuntime
         _selected = ""
     End Sub
     Private Shared Function CloudRequestError(ByVal statusCode As Integer, ByVal detail As String) As String
-        SilaActivationLog.Append("Cloud", "Request", "", 0, SilaActivationMessages.RecognizedServerCode(detail))
-        Return SilaActivationMessages.CloudError(statusCode, detail)
+        VelratoActivationLog.Append("Cloud", "Request", "", 0, VelratoActivationMessages.RecognizedServerCode(detail))
+        Return VelratoActivationMessages.CloudError(statusCode, detail)
     End Function
     Private Shared Function CloudErrorCode(ByVal detail As String) As String
         Try
@@ -173,13 +173,13 @@ Partial Public NotInheritable Class SilaCloudRuntime
         Get
             Dim company = SelectedCloudCompany
             Return If(company Is Nothing, New String() {}, _
-                SilaCloudTrialFeaturePolicy.EffectiveFeatures(company.Lifecycle, company.Features))
+                VelratoCloudTrialFeaturePolicy.EffectiveFeatures(company.Lifecycle, company.Features))
         End Get
     End Property
     Public Shared Function IsCloudFeatureAllowed(ByVal permissionTag As String) As Boolean
         Dim company = SelectedCloudCompany
         Return company IsNot Nothing AndAlso _
-            SilaCloudTrialFeaturePolicy.IsAllowed(company.Lifecycle, CloudEntitlementAllowed, company.Features, permissionTag)
+            VelratoCloudTrialFeaturePolicy.IsAllowed(company.Lifecycle, CloudEntitlementAllowed, company.Features, permissionTag)
     End Function
     Public Shared Function TrialCaption(Optional ByVal company As SilaCloudCompany = Nothing) As String
         If company Is Nothing Then company = SelectedCloudCompany

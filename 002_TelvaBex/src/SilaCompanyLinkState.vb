@@ -74,8 +74,8 @@ Friend NotInheritable Class SilaCompanyLinkState
     ''' </summary>
     Public Shared Function SessionConnectionString(value As String, companyKey As String) As String
         If String.IsNullOrWhiteSpace(value) OrElse
-           Not SilaBranchProfileStore.HasAny() OrElse
-           SilaBranchProfileStore.TryLoad(companyKey) Is Nothing Then
+           Not VelratoBranchProfileStore.HasAny() OrElse
+           VelratoBranchProfileStore.TryLoad(companyKey) Is Nothing Then
             Return value
         End If
 

@@ -106,13 +106,13 @@ Public NotInheritable Class SilaCompanySeedService
 
         If isBirth Then
             Try
-                SilaNewCompanyProvisioning.EnsureAdministratorRoleAtBirth(connectionString)
-                SilaNewCompanyProvisioning.Complete(connectionString)
+                VelratoNewCompanyProvisioning.EnsureAdministratorRoleAtBirth(connectionString)
+                VelratoNewCompanyProvisioning.Complete(connectionString)
                 ' Successful provisioning skips SeedBooks. If it throws, the error is captured and
                 ' seeding falls through to SeedBooks with messages shown.
                 Return
             Catch ex As Exception
-                SilaFailureDiagnostics.Capture(ex, "SilaCompanySeedService.SeedAtFirstLogin", "new company provisioning", Nothing)
+                VelratoFailureDiagnostics.Capture(ex, "SilaCompanySeedService.SeedAtFirstLogin", "new company provisioning", Nothing)
             End Try
         End If
 

@@ -247,7 +247,7 @@ Public NotInheritable Class SilaCostAccountingAnalyticsService
             Return SilaProcessResult.CreateFailure(T("clarifyCost"), "")
         End If
 
-        Dim pickedCostCenter = SilaCostCenterResolver.LookupById(entityId, logContext)
+        Dim pickedCostCenter = VelratoCostCenterResolver.LookupById(entityId, logContext)
         If pickedCostCenter Is Nothing OrElse Not pickedCostCenter.Id.HasValue Then
             Return SilaProcessResult.CreateFailure(T("notFoundCost") & entityId.ToString(CultureInfo.InvariantCulture) & "." & vbCrLf & T("clarifyCost"), "")
         End If
@@ -293,22 +293,22 @@ Public NotInheritable Class SilaCostAccountingAnalyticsService
 
         Dim rows As New List(Of InlineKeyboardButton())()
         rows.Add({
-            SilaTelegramInlinePicker.BuildCallbackButton(T("profitBtn"), "ca|" & pending.SessionId & "|profit|0", logContext)
+            VelratoTelegramInlinePicker.BuildCallbackButton(T("profitBtn"), "ca|" & pending.SessionId & "|profit|0", logContext)
         })
         rows.Add({
-            SilaTelegramInlinePicker.BuildCallbackButton(T("expenseBtn"), "ca|" & pending.SessionId & "|expense|0", logContext)
+            VelratoTelegramInlinePicker.BuildCallbackButton(T("expenseBtn"), "ca|" & pending.SessionId & "|expense|0", logContext)
         })
         rows.Add({
-            SilaTelegramInlinePicker.BuildCallbackButton(T("revenueBtn"), "ca|" & pending.SessionId & "|revenue|0", logContext)
+            VelratoTelegramInlinePicker.BuildCallbackButton(T("revenueBtn"), "ca|" & pending.SessionId & "|revenue|0", logContext)
         })
         rows.Add({
-            SilaTelegramInlinePicker.BuildCallbackButton(T("compareBtn"), "ca|" & pending.SessionId & "|compare|0", logContext)
+            VelratoTelegramInlinePicker.BuildCallbackButton(T("compareBtn"), "ca|" & pending.SessionId & "|compare|0", logContext)
         })
         rows.Add({
-            SilaTelegramInlinePicker.BuildCallbackButton(T("summaryBtn"), "ca|" & pending.SessionId & "|summary|0", logContext)
+            VelratoTelegramInlinePicker.BuildCallbackButton(T("summaryBtn"), "ca|" & pending.SessionId & "|summary|0", logContext)
         })
         rows.Add({
-            SilaTelegramInlinePicker.BuildCallbackButton(T("missingBtn"), "ca|" & pending.SessionId & "|missing|0", logContext)
+            VelratoTelegramInlinePicker.BuildCallbackButton(T("missingBtn"), "ca|" & pending.SessionId & "|missing|0", logContext)
         })
 
         Dim markup As New InlineKeyboardMarkup(rows)
@@ -580,7 +580,7 @@ Public NotInheritable Class SilaCostAccountingAnalyticsService
     Private Shared Function ResolveOneCostCenter(chatId As Long, draft As SilaCostAccountingDraft, sourceText As String, pendingType As String, logContext As SilaAiLogContext) As SilaProcessResult
         ' Returns Nothing when the id was written into the draft. Otherwise it returns a picker or
         ' a not-found failure for the caller to send back.
-        Dim resolution = SilaCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = sourceText}, logContext)
+        Dim resolution = VelratoCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = sourceText}, logContext)
 
         If resolution IsNot Nothing AndAlso resolution.IsResolved Then
             If pendingType = EntitySecondCostCenter Then
@@ -632,7 +632,7 @@ Public NotInheritable Class SilaCostAccountingAnalyticsService
         }
         SilaAiSessionStore.SavePendingPlan(pending)
 
-        Dim markup = SilaTelegramInlinePicker.BuildPicker(pending.SessionId, pendingType, options, logContext)
+        Dim markup = VelratoTelegramInlinePicker.BuildPicker(pending.SessionId, pendingType, options, logContext)
         ' A second-center pick gets its own prompt. In comparison mode the first pick is labelled
         ' as the first center. Otherwise the generic prompt is used.
         Dim prompt = If(pendingType = EntitySecondCostCenter, T("chooseSecondCostCenter"), If(draft.Mode = "comparison", T("chooseFirstCostCenter"), T("chooseCostCenter")))
@@ -1297,7 +1297,7 @@ ORDER BY n.DocumentDate ASC, q.QaidID ASC"
     ''' fail.
     ''' </summary>
     Private Shared Function Normalize(value As String) As String
-        Return SilaCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant().Trim()
+        Return VelratoCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant().Trim()
     End Function
 
     ''' <summary>

@@ -60,7 +60,7 @@ Public NotInheritable Class SilaCostCenterEntryService
         ' Cache clearing is best effort; a failure here does not undo the saved row.
         If result.EnabledCostCenters Then
             Try
-                SilaReadOnlyDataLoader.InvalidateCachedKey(SilaCostCenterSettings.CacheKey)
+                VelratoReadOnlyDataLoader.InvalidateCachedKey(SilaCostCenterSettings.CacheKey)
             Catch
             End Try
         End If

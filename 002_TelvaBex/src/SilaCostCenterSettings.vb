@@ -34,7 +34,7 @@ Public NotInheritable Class SilaCostCenterSettings
 
             Dim rawValue As String = TelvaBexModule.OBJ.GetValue(GlobalSettingQuery, ColumnName)
             If String.IsNullOrWhiteSpace(rawValue) Then Return False
-            Return Not SilaProjectSettings.IsOn(rawValue)
+            Return Not VelratoProjectSettings.IsOn(rawValue)
         Catch
             Return False
         End Try
@@ -54,7 +54,7 @@ Public NotInheritable Class SilaCostCenterSettings
             ' In SQL, a missing column, missing row or NULL value all read as 1, so only a stored
             ' 0 counts as off. The cache key is shared with IsEnabledCachedAsync and cleared after
             ' the first cost center is saved.
-            Dim rawValue As Object = SilaReadOnlyDataLoader.GetCachedScalar(CacheKey, _
+            Dim rawValue As Object = VelratoReadOnlyDataLoader.GetCachedScalar(CacheKey, _
                 "SELECT CASE WHEN COL_LENGTH(N'dbo.TblProgSetting',N'UseCostCenters') IS NULL THEN 1 " & _
                 "ELSE ISNULL((SELECT TOP(1) CONVERT(int,ISNULL(UseCostCenters,1)) FROM TblProgSetting " & _
                 "WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber),1) END", 15)
@@ -67,7 +67,7 @@ Public NotInheritable Class SilaCostCenterSettings
 
     Public Shared Async Function IsEnabledCachedAsync(ByVal cancellationToken As Threading.CancellationToken) As Threading.Tasks.Task(Of Boolean)
         Try
-            Dim rawValue As Object = Await SilaReadOnlyDataLoader.GetCachedScalarAsync(CacheKey, _
+            Dim rawValue As Object = Await VelratoReadOnlyDataLoader.GetCachedScalarAsync(CacheKey, _
                 "SELECT CASE WHEN COL_LENGTH(N'dbo.TblProgSetting',N'UseCostCenters') IS NULL THEN 1 " & _
                 "ELSE ISNULL((SELECT TOP(1) CONVERT(int,ISNULL(UseCostCenters,1)) FROM TblProgSetting " & _
                 "WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber),1) END", 15, cancellationToken).ConfigureAwait(False)

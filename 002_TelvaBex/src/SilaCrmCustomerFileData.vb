@@ -24,7 +24,7 @@ Public NotInheritable Class SilaCrmCustomerFileData
                 Try
                     ' A phone that cannot be normalized to E.164 is dropped rather than failing
                     ' the whole link.
-                    ph = SilaWhatsAppE164.Normalize(ph)
+                    ph = VelratoWhatsAppE164.Normalize(ph)
                 Catch ex As ArgumentException
                     ph = Nothing
                 End Try

@@ -70,7 +70,7 @@ Public NotInheritable Class SilaCrmDesktop
                 Dim tree As Long = CLng(OBJ.ToDec(TreeDr("TreeID_Customer"), Nothing)) : f.UseCardRoots(FrmSearchTree.CardRootMatch.ParentOrThirdLevel, tree)
                 ' User 0 skips the per-category filtering, as it does in the other permission
                 ' checks in this class.
-                If SilaWorkspaceAuthorizationService.CurrentUserNumber() <> 0 Then
+                If VelratoWorkspaceAuthorizationService.CurrentUserNumber() <> 0 Then
                     Dim categoryRoots As New List(Of Long)
                     For Each item As String In {"Customer", "Supplier", "Employee", "Masrof", "Khazena", "Bank", "Mandob", "OtherMaden", "OtherDaen"}
                         If TreeDr.Table.Columns.Contains("TreeID_" & item) AndAlso FrmSearchTree.CanCreateAccountType("Bar" & item) Then
@@ -97,26 +97,26 @@ Public NotInheritable Class SilaCrmDesktop
         ' The user and the connection are captured at creation. The callback below throws once
         ' either changes, so an open service stops working after a user or database switch. The
         ' comparison is ordinal, so any textual difference counts as a change.
-        Dim expectedConnection As String = OBJ.SQLconn.ConnectionString, expectedUser As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim expectedConnection As String = OBJ.SQLconn.ConnectionString, expectedUser As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         Return New SilaCrmService(expectedConnection, expectedUser, Sub()
-                                                                        If expectedUser <> SilaWorkspaceAuthorizationService.CurrentUserNumber() OrElse Not String.Equals(expectedConnection, OBJ.SQLconn.ConnectionString, StringComparison.Ordinal) Then Throw New UnauthorizedAccessException("تغير المستخدم أو قاعدة البيانات؛ افتح CRM مجددًا")
-                                                                    End Sub, AddressOf SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts, AddressOf DemandDocument, AddressOf HasLicense, AddressOf CanManageSetup, AddressOf DemandAccount)
+                                                                        If expectedUser <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() OrElse Not String.Equals(expectedConnection, OBJ.SQLconn.ConnectionString, StringComparison.Ordinal) Then Throw New UnauthorizedAccessException("تغير المستخدم أو قاعدة البيانات؛ افتح CRM مجددًا")
+                                                                    End Sub, AddressOf VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts, AddressOf DemandDocument, AddressOf HasLicense, AddressOf CanManageSetup, AddressOf DemandAccount)
     End Function
     Public Shared Function Available() As Boolean
         ' A negative user number never gets CRM.
-        Return SilaWorkspaceAuthorizationService.CurrentUserNumber() >= 0 AndAlso HasLicense() AndAlso RoleAllowsCrm()
+        Return VelratoWorkspaceAuthorizationService.CurrentUserNumber() >= 0 AndAlso HasLicense() AndAlso RoleAllowsCrm()
     End Function
     Private Shared Function RoleAllowsCrm() As Boolean
-        If SilaWorkspaceAuthorizationService.CurrentUserNumber() = 0 Then Return True
+        If VelratoWorkspaceAuthorizationService.CurrentUserNumber() = 0 Then Return True
         ' This is permissive. Only an explicit non-null 0 in BarCRM denies, while a missing row, a
         ' missing column or NULL allows.
         Return UserDr Is Nothing OrElse Not UserDr.Table.Columns.Contains("BarCRM") OrElse IsDBNull(UserDr("BarCRM")) OrElse Convert.ToInt64(UserDr("BarCRM")) <> 0
     End Function
     Public Shared Function HasLicense() As Boolean
-        Return SilaModuleAccessService.PermissionLicenseAllowed("BarCRM", False)
+        Return VelratoModuleAccessService.PermissionLicenseAllowed("BarCRM", False)
     End Function
     Public Shared Function CanManageSetup() As Boolean
-        Dim user = SilaWorkspaceAuthorizationService.CurrentUserNumber() : If user = 0 Then Return True
+        Dim user = VelratoWorkspaceAuthorizationService.CurrentUserNumber() : If user = 0 Then Return True
         ' A negative user number never manages setup, and user 0 always does.
         If user < 0 Then Return False
         Using c As New Data.SqlClient.SqlConnection(OBJ.SQLconn.ConnectionString) : c.Open()
@@ -160,7 +160,7 @@ Public NotInheritable Class SilaCrmDesktop
         Try
             If Not Available() Then Return
             Dim service = CreateService() : service.EnsureReadyForUse() : service.GetAccess()
-            Dim f As Form = New FrmCrmDeals(service) : SilaFormPlacement.CenterOnOwner(f, owner, False) : f.Show(owner)
+            Dim f As Form = New FrmCrmDeals(service) : VelratoFormPlacement.CenterOnOwner(f, owner, False) : f.Show(owner)
         Catch ex As Exception
             FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "SilaCrmDesktop.OpenDeals", owner, ex.Message, MessageBoxIcon.Error, "")
         End Try
@@ -169,7 +169,7 @@ Public NotInheritable Class SilaCrmDesktop
         Try
             If Not Available() Then Return
             Dim service = CreateService() : service.EnsureReadyForUse() : service.GetAccess()
-            Dim f As Form = New FrmCrmCases(service) : SilaFormPlacement.CenterOnOwner(f, owner, False) : f.Show(owner)
+            Dim f As Form = New FrmCrmCases(service) : VelratoFormPlacement.CenterOnOwner(f, owner, False) : f.Show(owner)
         Catch ex As Exception
             FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "SilaCrmDesktop.OpenCases", owner, ex.Message, MessageBoxIcon.Error, "")
         End Try
@@ -188,8 +188,8 @@ Public NotInheritable Class SilaCrmDesktop
     ''' For other users, a missing column, NULL or 0 denies.
     ''' </summary>
     Public Shared Sub DemandPermission(ByVal permission As String)
-        If Not SilaModuleAccessService.PermissionLicenseAllowed(permission, True) Then Throw New UnauthorizedAccessException("الميزة غير متاحة في الترخيص")
-        If SilaWorkspaceAuthorizationService.CurrentUserNumber() = 0 Then Return
+        If Not VelratoModuleAccessService.PermissionLicenseAllowed(permission, True) Then Throw New UnauthorizedAccessException("الميزة غير متاحة في الترخيص")
+        If VelratoWorkspaceAuthorizationService.CurrentUserNumber() = 0 Then Return
         If UserDr Is Nothing OrElse Not UserDr.Table.Columns.Contains(permission) OrElse IsDBNull(UserDr(permission)) OrElse Convert.ToInt64(UserDr(permission)) = 0 Then Throw New UnauthorizedAccessException("لا تملك صلاحية المستند الأصلي")
     End Sub
     ''' <summary>
@@ -208,7 +208,7 @@ Public NotInheritable Class SilaCrmDesktop
             ' f.DocumentType holds a sheet id, while s.DocumentType is the base type used to pick
             ' the permission. Exactly one row must pass the deleted flag and the related-invoice
             ' access filter.
-            Dim t = SilaCrmService.Table(c, Nothing, "SELECT s.DocumentType FROM dbo.TblFatora f JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType WHERE f.FatoraID=@id AND f.DocumentType=@type AND ISNULL(f.Del,0)<>1" & SilaSalesWorkspaceDataService.RelatedInvoiceAccessFilter("f"), "@id", documentId, "@type", documentType)
+            Dim t = SilaCrmService.Table(c, Nothing, "SELECT s.DocumentType FROM dbo.TblFatora f JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType WHERE f.FatoraID=@id AND f.DocumentType=@type AND ISNULL(f.Del,0)<>1" & VelratoSalesWorkspaceDataService.RelatedInvoiceAccessFilter("f"), "@id", documentId, "@type", documentType)
             If t.Rows.Count <> 1 Then Throw New UnauthorizedAccessException("المستند خارج نطاق بياناتك أو غير متاح")
             DemandPermission(DocumentPermission(CInt(t.Rows(0)(0))))
         End Using
@@ -229,7 +229,7 @@ Public NotInheritable Class SilaCrmDesktop
         Using c As New Data.SqlClient.SqlConnection(OBJ.SQLconn.ConnectionString) : c.Open()
             ' The IN list is built from the fixed integers above. Only the 500 newest documents by
             ' date are returned.
-            Return SilaCrmService.Table(c, Nothing, "SELECT TOP(500) f.FatoraID AS DocumentId,f.DocumentType,s.SheetName AS Caption,f.DocumentDate FROM dbo.TblFatora f JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType WHERE f.TreeID=@tree AND ISNULL(f.Del,0)<>1 AND s.DocumentType IN(" & String.Join(",", allowed) & ")" & SilaSalesWorkspaceDataService.RelatedInvoiceAccessFilter("f") & " ORDER BY f.DocumentDate DESC", "@tree", CLng(pr("TreeID")))
+            Return SilaCrmService.Table(c, Nothing, "SELECT TOP(500) f.FatoraID AS DocumentId,f.DocumentType,s.SheetName AS Caption,f.DocumentDate FROM dbo.TblFatora f JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType WHERE f.TreeID=@tree AND ISNULL(f.Del,0)<>1 AND s.DocumentType IN(" & String.Join(",", allowed) & ")" & VelratoSalesWorkspaceDataService.RelatedInvoiceAccessFilter("f") & " ORDER BY f.DocumentDate DESC", "@tree", CLng(pr("TreeID")))
         End Using
     End Function
     Public Shared Function ReferenceData(ByVal s As SilaCrmService, ByVal field As String, ByVal partyId As Long) As Data.DataTable
@@ -240,7 +240,7 @@ Public NotInheritable Class SilaCrmDesktop
             Case "OwnerUser"
                 Dim u = s.Users(), t As New Data.DataTable : t.Columns.Add("ID", GetType(Long)) : t.Columns.Add("Name", GetType(String))
                 ' Only user 0 gets an owner row with ID 0.
-                If SilaWorkspaceAuthorizationService.CurrentUserNumber() = 0 Then t.Rows.Add(0L, "مسؤول سيلا")
+                If VelratoWorkspaceAuthorizationService.CurrentUserNumber() = 0 Then t.Rows.Add(0L, "مسؤول سيلا")
                 For Each r As Data.DataRow In u.Rows : t.Rows.Add(CLng(r("UserNo")), CStr(r("UserName"))) : Next
                 Return t
             Case "TreeID", "CurrencyId"
@@ -262,7 +262,7 @@ Public NotInheritable Class SilaCrmDesktop
         If Not m.ContainsKey(field) Then Return Nothing
         ' The row filter uses the mapped kind, never the caller's field text.
         Dim l = s.List("Lookup", 0L, False, ""), t2 = (New Data.DataView(l) With {.RowFilter = "Kind='" & m(field) & "'", .Sort = "SortOrder ASC"}).ToTable()
-        If field = "TeamId" AndAlso SilaWorkspaceAuthorizationService.CurrentUserNumber() = 0 Then
+        If field = "TeamId" AndAlso VelratoWorkspaceAuthorizationService.CurrentUserNumber() = 0 Then
             ' The team row with ID 0 is inserted first and only for user 0.
             Dim r = t2.NewRow() : r("ID") = 0L : r("Name") = "إدارة سيلا" : t2.Rows.InsertAt(r, 0)
         End If
@@ -271,7 +271,7 @@ Public NotInheritable Class SilaCrmDesktop
     Public Shared Sub NewQuotation(ByVal owner As Form, ByVal s As SilaCrmService, ByVal dealId As Long)
         DemandPermission("BarFatoraTempPay")
         ' Both the service's amount flag and the user-level amount right are required.
-        If Not s.GetAccess().CanAmounts OrElse Not SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then Throw New UnauthorizedAccessException("إنشاء العرض يحتاج صلاحية المبالغ والمستند الأصلي")
+        If Not s.GetAccess().CanAmounts OrElse Not VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then Throw New UnauthorizedAccessException("إنشاء العرض يحتاج صلاحية المبالغ والمستند الأصلي")
         Dim d = s.Read("Deal", dealId), pr = s.Read("Party", CLng(d("PartyId")))
         If IsDBNull(pr("TreeID")) Then Throw New InvalidOperationException("اربط العميل بحسابه في بطاقة العميل أولًا؛ يمكنك إنشاء الحساب من بطاقات سيلا")
         Dim f As New FrmFatora With {.FormType_Number = 5, .Text = "عرض سعر — " & CStr(d("Name"))}
@@ -311,7 +311,7 @@ Public NotInheritable Class SilaCrmDesktop
         Dim empty As New Data.DataTable
         ' Missing rights or an unlinked account return a table with no columns rather than
         ' throwing. Callers cannot tell this apart from an account without balances.
-        If Not s.GetAccess().CanAmounts OrElse Not SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then Return empty
+        If Not s.GetAccess().CanAmounts OrElse Not VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then Return empty
         Try
             DemandPermission("BarTreeHaraka")
         Catch ex As UnauthorizedAccessException
@@ -349,7 +349,7 @@ Public NotInheritable Class SilaCrmDesktop
                 Case Else : Throw New InvalidOperationException("افتح هذا النوع من شاشة مستنداته الأصلية في سيلا")
             End Select
             DemandPermission(permission)
-            If Not s.GetAccess().CanAmounts OrElse Not SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then Throw New UnauthorizedAccessException("عرض المستند المالي يحتاج صلاحية المبالغ")
+            If Not s.GetAccess().CanAmounts OrElse Not VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then Throw New UnauthorizedAccessException("عرض المستند المالي يحتاج صلاحية المبالغ")
             ' A document in the current database opens in the full document form after
             ' DemandDocument. Documents from other databases only get the read-only view below.
             If String.Equals(caller, b.InitialCatalog, StringComparison.OrdinalIgnoreCase) Then
@@ -357,7 +357,7 @@ Public NotInheritable Class SilaCrmDesktop
                 Dim f As New FrmFatora With {.FormType_Number = type, .DocumentType_Sheet = typ, .SelectedFatoraID = documentId, .Text = CStr(r("Caption"))}
                 f.Show(owner) : Return
             End If
-            Dim user = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+            Dim user = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
             ' The sheet right is checked against the user's group in the current database, because
             ' the user row lives there. User 0 skips this check.
             If user <> 0 Then
@@ -367,7 +367,7 @@ Public NotInheritable Class SilaCrmDesktop
                 End Using
             End If
             ' Header and items are read through the linked database's connection.
-            Dim h = SilaCrmService.Table(c, Nothing, "SELECT f.FatoraID,f.DocumentType,f.DocumentDate,f.TreeID,f.CurrID,f.CurrFatoraTotal FROM dbo.TblFatora f WHERE f.FatoraID=@id AND f.DocumentType=@type AND ISNULL(f.Del,0)<>1" & SilaSalesWorkspaceDataService.RelatedInvoiceAccessFilter("f"), "@id", documentId, "@type", typ)
+            Dim h = SilaCrmService.Table(c, Nothing, "SELECT f.FatoraID,f.DocumentType,f.DocumentDate,f.TreeID,f.CurrID,f.CurrFatoraTotal FROM dbo.TblFatora f WHERE f.FatoraID=@id AND f.DocumentType=@type AND ISNULL(f.Del,0)<>1" & VelratoSalesWorkspaceDataService.RelatedInvoiceAccessFilter("f"), "@id", documentId, "@type", typ)
             If h.Rows.Count <> 1 Then Throw New InvalidOperationException("المستند غير موجود في الأرشيف المحدد")
             Using f As New DevExpress.XtraEditors.XtraForm With {.Text = "مستند مؤرشف — " & b.InitialCatalog, .Size = New Drawing.Size(1000, 600), .RightToLeft = RightToLeft.Yes, .RightToLeftLayout = True, .StartPosition = FormStartPosition.CenterParent}
                 Dim t As New DevExpress.XtraTab.XtraTabControl With {.Dock = DockStyle.Fill}, i = SilaCrmService.Table(c, Nothing, "SELECT ItemID,FatoraKmia,CurrSar FROM dbo.TblFatoraHaraka WHERE FatoraID=@id AND DocumentType=@type", "@id", documentId, "@type", typ)

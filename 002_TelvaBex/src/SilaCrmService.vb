@@ -399,7 +399,7 @@ Public NotInheritable Class SilaCrmService
             Next
             If kind = "Contact" Then
                 Dim phoneForStorage = SilaCrmRules.Text(v, "WhatsApp")
-                If phoneForStorage <> "" Then v("WhatsApp") = SilaWhatsAppE164.Normalize(phoneForStorage)
+                If phoneForStorage <> "" Then v("WhatsApp") = VelratoWhatsAppE164.Normalize(phoneForStorage)
                 SilaCrmRules.ValidateContact(v)
                 ' A new WhatsApp number with unchanged evidence would carry the old number's
                 ' consent over to it. The save is refused unless the evidence changes or the
@@ -476,7 +476,7 @@ Public NotInheritable Class SilaCrmService
                 ' accountGuard runs only when TreeID is new or changed. A card whose account is
                 ' kept as it is still saves after the guard's rules tighten.
                 If treeId > 0 AndAlso accountGuard IsNot Nothing AndAlso (current Is Nothing OrElse SilaCrmRules.Number(v, "TreeID") <> If(IsDBNull(current("TreeID")), 0, CLng(current("TreeID")))) Then accountGuard.Invoke(treeId)
-                If SilaCrmRules.Text(v, "Phone") <> "" Then v("Phone") = SilaWhatsAppE164.Normalize(SilaCrmRules.Text(v, "Phone"))
+                If SilaCrmRules.Text(v, "Phone") <> "" Then v("Phone") = VelratoWhatsAppE164.Normalize(SilaCrmRules.Text(v, "Phone"))
                 If SilaCrmRules.Number(v, "TreeID") > 0 AndAlso Convert.ToInt32(Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblTree WHERE TreeID=@id AND ISNULL(Del,0)<>1", "@id", SilaCrmRules.Number(v, "TreeID"))) <> 1 Then Throw New ArgumentException("الحساب المالي غير متاح")
             ElseIf kind = "Field" Then
                 SilaCrmRules.ValidateField(v)
@@ -540,7 +540,7 @@ Public NotInheritable Class SilaCrmService
             Dim a = Access(c, Nothing, False)
             Dim normalizedPhone = phone
             Try
-                normalizedPhone = SilaWhatsAppE164.Normalize(phone)
+                normalizedPhone = VelratoWhatsAppE164.Normalize(phone)
             Catch e As ArgumentException
             End Try
             Return Table(c, Nothing, "SELECT DISTINCT TOP(20) r.ID,r.Name,r.Phone FROM dbo.TblCrmParty r LEFT JOIN dbo.TblCrmContact x ON x.PartyId=r.ID WHERE r.Archived=0 AND " & Visibility("Party", a) & " AND ((@name<>N'' AND r.Name LIKE @like) OR (@phone<>N'' AND (r.Phone=@phone OR x.WhatsApp=@phone)))", "@name", name.Trim, "@like", "%" & name.Trim & "%", "@phone", normalizedPhone)
@@ -770,7 +770,7 @@ Public NotInheritable Class SilaCrmService
             If SilaCrmRules.HasUnresolvedTokens(request.Text) Then Throw New ArgumentException("أكمل بيانات القالب قبل الإرسال")
             ' The recipient is stored normalized, so dispatch can compare it against the contact's
             ' current number.
-            Execute(c, t, "INSERT dbo.TblCrmMessage(RequestId,PartyId,EntityKind,EntityId,ContactId,Recipient,UserNo) VALUES(@r,@p,@k,@id,@contact,@phone,@u)", "@r", request.RequestId, "@p", partyId, "@k", kind, "@id", entityId, "@contact", contactId, "@phone", SilaWhatsAppE164.Normalize(request.RecipientE164), "@u", request.UserId.Value)
+            Execute(c, t, "INSERT dbo.TblCrmMessage(RequestId,PartyId,EntityKind,EntityId,ContactId,Recipient,UserNo) VALUES(@r,@p,@k,@id,@contact,@phone,@u)", "@r", request.RequestId, "@p", partyId, "@k", kind, "@id", entityId, "@contact", contactId, "@phone", VelratoWhatsAppE164.Normalize(request.RecipientE164), "@u", request.UserId.Value)
             service.Audit(c, t, partyId, kind, entityId, "إضافة رسالة إلى طابور واتساب", request.RequestId.ToString)
         End If
     End Sub
@@ -843,7 +843,7 @@ Public NotInheritable Class SilaCrmService
         If CLng(contact("PartyId")) <> partyId OrElse CBool(contact("Archived")) OrElse Not {"Requested", "Consented"}.Contains(CStr(contact("Consent"))) OrElse String.IsNullOrWhiteSpace(Convert.ToString(contact("Evidence"))) Then Throw New UnauthorizedAccessException("جهة الاتصال غير متاحة أو أوقفت التواصل أو لم يوثق طلبها")
         ' Both sides are normalized before comparing, so formatting differences alone do not block
         ' a send.
-        If SilaWhatsAppE164.Normalize(Convert.ToString(contact("WhatsApp"))) <> SilaWhatsAppE164.Normalize(recipient) Then Throw New InvalidOperationException("تغير رقم جهة الاتصال؛ راجع المستلم")
+        If VelratoWhatsAppE164.Normalize(Convert.ToString(contact("WhatsApp"))) <> VelratoWhatsAppE164.Normalize(recipient) Then Throw New InvalidOperationException("تغير رقم جهة الاتصال؛ راجع المستلم")
         Return partyId
     End Function
 

@@ -459,7 +459,7 @@ Public Class SilaCurrencyChargeGridUi
         If _amountInkEditor Is Nothing Then Return
         _amountInkEditor.RightToLeft = System.Windows.Forms.RightToLeft.No
         ' the normal ink is restored when the editor closes
-        _amountNormalInk = SilaWorkspaceThemeHelper.WindowTextColor
+        _amountNormalInk = VelratoWorkspaceThemeHelper.WindowTextColor
         AddHandler _amountInkEditor.TextChanged, AddressOf UpdateAmountInk
         AddHandler _amountInkEditor.EditValueChanged, AddressOf UpdateAmountInk
         UpdateAmountInk(Nothing, EventArgs.Empty)
@@ -502,7 +502,7 @@ Public Class SilaCurrencyChargeGridUi
             Case "Amount", "Direction"
                 Dim row As DataRow = _view.GetDataRow(e.RowHandle)
                 Dim expense As Boolean = row IsNot Nothing AndAlso AmountOf(row) < 0D
-                e.Appearance.ForeColor = If(expense, Color.Red, SilaWorkspaceThemeHelper.WindowTextColor)
+                e.Appearance.ForeColor = If(expense, Color.Red, VelratoWorkspaceThemeHelper.WindowTextColor)
                 e.Appearance.Options.UseForeColor = True
         End Select
     End Sub

@@ -211,7 +211,7 @@ Private Function ExecutePermissionUserWrite(container As System.Windows.Forms.Co
                 result.NeedsRefresh = True
             End Try
             Try
-                SilaWorkspaceAuthorizationService.InvalidateDataScopeCache()
+                VelratoWorkspaceAuthorizationService.InvalidateDataScopeCache()
             Catch
                 result.NeedsRefresh = True
             End Try
@@ -341,7 +341,7 @@ End Function
     Private Shared Function TryInsertInvoiceLineWithGuard(quotedTable As String, schemaRows As DataTable, row As DataRow, connection As SqlConnection, transaction As SqlTransaction) As Boolean
         ' Returning False lets the caller insert by another route. That happens when the switch is
         ' off, the key columns are missing, or the line is a service line.
-        If Not SilaStartupPerformanceSwitches.InvoiceEntryBatch Then Return False
+        If Not VelratoStartupPerformanceSwitches.InvoiceEntryBatch Then Return False
         If Not row.Table.Columns.Contains("FatoraID") OrElse Not row.Table.Columns.Contains("DocumentType") Then Return False
         If row.Table.Columns.Contains("HospitalInfo") AndAlso Not row.IsNull("HospitalInfo") AndAlso String.Equals(Convert.ToString(row("HospitalInfo"), CultureInfo.InvariantCulture), "fat_khedma", StringComparison.OrdinalIgnoreCase) Then Return False
         ' Defaults are applied before the null check so they can supply the invoice and sheet.

@@ -519,7 +519,7 @@ Partial Public Class SilaDataAccess
     End Function
 
     Public Function SqlCommand(queryString As String, Optional protectLogFullRetry As Boolean = False) As String
-        If Not SilaWorkspacePerformanceOptions.EnablePerformanceTrace Then Return SqlCommandCore(queryString, protectLogFullRetry)
+        If Not VelratoWorkspacePerformanceOptions.EnablePerformanceTrace Then Return SqlCommandCore(queryString, protectLogFullRetry)
         Dim callerName = ResolveDataAccessCallerName()
         Dim result = SqlCommandCore(queryString, protectLogFullRetry)
         If Not String.IsNullOrEmpty(result) Then

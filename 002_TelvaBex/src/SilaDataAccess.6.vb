@@ -85,7 +85,7 @@ Partial Public Class SilaDataAccess
                     End Try
 
                     If recovered Then
-                        SilaFailureDiagnostics.Capture(sqlEx, "Login.LogFullHealed", "", Nothing)
+                        VelratoFailureDiagnostics.Capture(sqlEx, "Login.LogFullHealed", "", Nothing)
                     End If
 
                     ' A retry happens only on the first attempt, inside a transaction whose
@@ -158,7 +158,7 @@ Partial Public Class SilaDataAccess
         ' on.
         SilaCompanyLinkState.GuardRead(SQLconn)
 
-        If Not SilaWorkspacePerformanceOptions.EnablePerformanceTrace Then
+        If Not VelratoWorkspacePerformanceOptions.EnablePerformanceTrace Then
             Return MyBase.GetDataTable(query)
         End If
 
@@ -181,7 +181,7 @@ Partial Public Class SilaDataAccess
     Public Overloads Function GetValue(ByVal query As String, ByVal field As String) As String
         SilaCompanyLinkState.GuardRead(SQLconn)
 
-        If Not SilaWorkspacePerformanceOptions.EnablePerformanceTrace Then
+        If Not VelratoWorkspacePerformanceOptions.EnablePerformanceTrace Then
             Return MyBase.GetValue(query, field)
         End If
 
@@ -202,7 +202,7 @@ Partial Public Class SilaDataAccess
     Public Overloads Function CheckRecordExsist(ByVal query As String) As Boolean
         SilaCompanyLinkState.GuardRead(SQLconn)
 
-        If Not SilaWorkspacePerformanceOptions.EnablePerformanceTrace Then
+        If Not VelratoWorkspacePerformanceOptions.EnablePerformanceTrace Then
             Return MyBase.CheckRecordExsist(query)
         End If
 
@@ -223,7 +223,7 @@ Partial Public Class SilaDataAccess
     Public Overloads Function CheckRecordExsist(ByVal tableName As String, ByVal criteriaName As String, ByVal criteriaValue As String, Optional criteriaIsString As Boolean = False) As Boolean
         SilaCompanyLinkState.GuardRead(SQLconn)
 
-        If Not SilaWorkspacePerformanceOptions.EnablePerformanceTrace Then
+        If Not VelratoWorkspacePerformanceOptions.EnablePerformanceTrace Then
             Return MyBase.CheckRecordExsist(tableName, criteriaName, criteriaValue, criteriaIsString)
         End If
 

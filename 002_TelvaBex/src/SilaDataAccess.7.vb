@@ -213,7 +213,7 @@ Partial Public Class SilaDataAccess
         Try
             Using conn As New SqlConnection(connectionString)
                 Dim commandText As String = ItemRatiosCommandText(loadExistingRows)
-                If SilaStartupPerformanceSwitches.InvoiceEntryBatch Then
+                If VelratoStartupPerformanceSwitches.InvoiceEntryBatch Then
                     conn.Open()
                     ' Serializable holds range locks until Commit. The rows, the automatic-row
                     ' count and the snapshot are therefore read from one consistent state of this

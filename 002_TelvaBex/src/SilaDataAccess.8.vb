@@ -418,12 +418,12 @@ Partial Public Class SilaDataAccess
                         Dim lockKeys As KeyValuePair(Of Long, Long)() = {New KeyValuePair(Of Long, Long)(request.Sheet, request.Invoice)}
                         Dim keyedLockSql As String = If(Not keyedLocksAvailable, "", SilaPostingLocks.EnterSqlPrefix(session.Connection, session.Transaction, lockKeys))
                         Dim keyedLocked As Boolean = Not String.IsNullOrEmpty(keyedLockSql)
-                        Dim lineOrderReady As Boolean = SilaDocumentLineOrder.IsReady(session.Connection, Nothing, True)
-                        lineOrderSql = SilaDocumentLineOrder.OrderSql(lineOrderReady, "b")
+                        Dim lineOrderReady As Boolean = VelratoDocumentLineOrder.IsReady(session.Connection, Nothing, True)
+                        lineOrderSql = VelratoDocumentLineOrder.OrderSql(lineOrderReady, "b")
                         Dim lockSql As String = If(Not keyedLocked,
                             "DECLARE @result int; EXEC @result=sys.sp_getapplock @Resource=N'Sila.Invoice.InventoryPosting',@LockMode=N'Exclusive',@LockOwner=N'Transaction',@LockTimeout=20000; IF @result<0 THROW 51000,N'تعذر بدء ترصيد الفاتورة؛ توجد عملية أخرى قيد الحفظ. أعد المحاولة بعد اكتمالها.',1; ",
                             keyedLockSql)
-                        grantCap = SilaStartupPerformanceSwitches.InvoiceEntryTripAGrantCap
+                        grantCap = VelratoStartupPerformanceSwitches.InvoiceEntryTripAGrantCap
                         Dim displayStatements As String() = request.DisplayStatements.Select(
                             Function(sql As String, index As Integer)
                                 Dim ordered As String = SilaInvoiceLineOrderService.ApplyReadOrder(sql, lineOrderSql)
@@ -432,7 +432,7 @@ Partial Public Class SilaDataAccess
                                 If index <> 0 OrElse Not grantCap Then
                                     Return ordered
                                 End If
-                                Return SilaReadOnlyDataLoader.CapInvoiceDisplayGrant(ordered)
+                                Return VelratoReadOnlyDataLoader.CapInvoiceDisplayGrant(ordered)
                             End Function).ToArray()
 
                         Dim batchSql As New StringBuilder()

@@ -359,7 +359,7 @@ Partial Public Class SilaDataAccess
                             End Using
                         End If
                         If refreshBalances Then
-                            If SilaPostingPerformanceSwitches.BatchedAccounts Then
+                            If VelratoPostingPerformanceSwitches.BatchedAccounts Then
                                 SilaInventoryAtomicOperations.RefreshAccountsBatched(accounts, connection, transaction)
                             Else
                                 ' Accounts are refreshed in ascending order. An id of 0 or less

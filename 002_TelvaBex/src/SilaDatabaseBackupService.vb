@@ -25,7 +25,7 @@ Public NotInheritable Class SilaDatabaseBackupService
     ''' closes it before returning.
     ''' </summary>
     Public Shared Function ReadLocation(connectionString As String) As SilaDatabaseBackupLocation
-        Using connection As New System.Data.SqlClient.SqlConnection(SilaPortableRestoreService.MasterConnection(connectionString))
+        Using connection As New System.Data.SqlClient.SqlConnection(VelratoPortableRestoreService.MasterConnection(connectionString))
             connection.Open()
             Return ReadLocation(connection)
         End Using
@@ -173,7 +173,7 @@ Public NotInheritable Class SilaDatabaseBackupService
             Dim database As String = New SqlConnectionStringBuilder(connectionString).InitialCatalog
             If String.IsNullOrWhiteSpace(database) Then Throw New InvalidOperationException("افتح الشركة المطلوبة قبل النسخ.")
 
-            Using connection As New System.Data.SqlClient.SqlConnection(SilaPortableRestoreService.MasterConnection(connectionString))
+            Using connection As New System.Data.SqlClient.SqlConnection(VelratoPortableRestoreService.MasterConnection(connectionString))
                 connection.Open()
                 Dim location As SilaDatabaseBackupLocation = ReadLocation(connection)
                 result.ServerMachine = location.ServerMachine

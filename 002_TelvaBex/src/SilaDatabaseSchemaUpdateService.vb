@@ -211,7 +211,7 @@ Public Module SilaDatabaseSchemaUpdateService
       result.ErrorMessage = FormatSchemaErrorForUser(versionError)
       Return result
     End If
-    SilaReadOnlyDataLoader.ClearSessionCache()
+    VelratoReadOnlyDataLoader.ClearSessionCache()
     result.Success = True
     Return result
   End Function
@@ -239,7 +239,7 @@ Public Module SilaDatabaseSchemaUpdateService
     Dim raw As String = If(rawError, "").Trim
     If raw = "" Then Return ""
 
-    SilaFailureDiagnostics.Capture(New InvalidOperationException("SILA_SCHEMA_PREPARATION_FAILED"),
+    VelratoFailureDiagnostics.Capture(New InvalidOperationException("SILA_SCHEMA_PREPARATION_FAILED"),
                                   "DatabaseSchema.Prepare", raw, Nothing)
 
     Return "لم يكتمل تجهيز قاعدة البيانات. تواصل مع الدعم الفني لإكمال التحديث قبل متابعة العمل."

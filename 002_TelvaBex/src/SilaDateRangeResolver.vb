@@ -142,7 +142,7 @@ Public NotInheritable Class SilaDateRangeResolver
     fromDate = Nothing
     toDate = Nothing
 
-    Dim normalized = SilaCanonicalTerms.NormalizeDigitsToWestern(If(question, "")).Trim()
+    Dim normalized = VelratoCanonicalTerms.NormalizeDigitsToWestern(If(question, "")).Trim()
     If normalized = "" Then Return False
 
     ' Every "to" spelling is folded into "الي" before matching. The last Replace must stay after
@@ -183,7 +183,7 @@ Public NotInheritable Class SilaDateRangeResolver
   End Function
 
   Public Shared Function StripDateExpressions(text As String) As String
-    Dim normalized = SilaCanonicalTerms.NormalizeDigitsToWestern(If(text, "")).Trim()
+    Dim normalized = VelratoCanonicalTerms.NormalizeDigitsToWestern(If(text, "")).Trim()
     If normalized = "" Then Return ""
 
     Dim datePattern = "(?:[0-9]{1,4}[\/\-\.][0-9]{1,2}(?:[\/\-\.][0-9]{1,4})?|اليوم|امس|أمس)"
@@ -237,16 +237,16 @@ Public NotInheritable Class SilaDateRangeResolver
 
     ' The first matching phrase wins, so any question containing "اليوم" resolves to today before
     ' week, month or year phrases are checked.
-    If SilaCanonicalTerms.ContainsAny(q, "اليوم", "هذا اليوم") Then Return "today"
-    If SilaCanonicalTerms.ContainsAny(q, "امس", "أمس") Then Return "yesterday"
-    If SilaCanonicalTerms.ContainsAny(q, "هذا الاسبوع", "هذا الأسبوع", "الاسبوع الحالي", "الأسبوع الحالي") Then Return "this_week"
-    If SilaCanonicalTerms.ContainsAny(q, "الاسبوع الماضي", "الأسبوع الماضي", "الاسبوع السابق", "الأسبوع السابق") Then Return "last_week"
-    If SilaCanonicalTerms.ContainsAny(q, "هذا الشهر", "الشهر الحالي") Then Return "this_month"
-    If SilaCanonicalTerms.ContainsAny(q, "الشهر الماضي", "الشهر السابق") Then Return "last_month"
-    If SilaCanonicalTerms.ContainsAny(q, "هذه السنه", "هذه السنة", "السنة الحالية", "هذا العام") Then Return "this_year"
-    If SilaCanonicalTerms.ContainsAny(q, "السنه الماضيه", "السنة الماضية", "السنه السابقه", "السنة السابقة", "العام الماضي", "العام السابق") Then Return "last_year"
+    If VelratoCanonicalTerms.ContainsAny(q, "اليوم", "هذا اليوم") Then Return "today"
+    If VelratoCanonicalTerms.ContainsAny(q, "امس", "أمس") Then Return "yesterday"
+    If VelratoCanonicalTerms.ContainsAny(q, "هذا الاسبوع", "هذا الأسبوع", "الاسبوع الحالي", "الأسبوع الحالي") Then Return "this_week"
+    If VelratoCanonicalTerms.ContainsAny(q, "الاسبوع الماضي", "الأسبوع الماضي", "الاسبوع السابق", "الأسبوع السابق") Then Return "last_week"
+    If VelratoCanonicalTerms.ContainsAny(q, "هذا الشهر", "الشهر الحالي") Then Return "this_month"
+    If VelratoCanonicalTerms.ContainsAny(q, "الشهر الماضي", "الشهر السابق") Then Return "last_month"
+    If VelratoCanonicalTerms.ContainsAny(q, "هذه السنه", "هذه السنة", "السنة الحالية", "هذا العام") Then Return "this_year"
+    If VelratoCanonicalTerms.ContainsAny(q, "السنه الماضيه", "السنة الماضية", "السنه السابقه", "السنة السابقة", "العام الماضي", "العام السابق") Then Return "last_year"
 
-    If Regex.IsMatch(SilaCanonicalTerms.NormalizeDigitsToWestern(q), "\d{1,4}[\/\-\.]\d{1,2}[\/\-\.]\d{1,4}") Then
+    If Regex.IsMatch(VelratoCanonicalTerms.NormalizeDigitsToWestern(q), "\d{1,4}[\/\-\.]\d{1,2}[\/\-\.]\d{1,4}") Then
       Return "custom"
     End If
 
@@ -256,10 +256,10 @@ Public NotInheritable Class SilaDateRangeResolver
   Private Shared Function TryParseFlexibleDateToken(token As String, ByRef parsedDate As Date) As Boolean
     parsedDate = Nothing
 
-    Dim value = SilaCanonicalTerms.NormalizeDigitsToWestern(If(token, "")).Trim()
+    Dim value = VelratoCanonicalTerms.NormalizeDigitsToWestern(If(token, "")).Trim()
     If value = "" Then Return False
 
-    Dim normalized = SilaCanonicalTerms.NormalizeArabic(value).ToLowerInvariant()
+    Dim normalized = VelratoCanonicalTerms.NormalizeArabic(value).ToLowerInvariant()
     If normalized = "اليوم" Then
       parsedDate = Date.Today
       Return True
@@ -317,10 +317,10 @@ Public NotInheritable Class SilaDateRangeResolver
     fromDate = Nothing
     toDate = Nothing
 
-    Dim normalizedQuestion = SilaCanonicalTerms.NormalizeDigitsToWestern(If(question, "")).Trim()
+    Dim normalizedQuestion = VelratoCanonicalTerms.NormalizeDigitsToWestern(If(question, "")).Trim()
     If normalizedQuestion = "" Then Return False
 
-    Dim questionText = SilaCanonicalTerms.NormalizeArabic(normalizedQuestion).ToLowerInvariant()
+    Dim questionText = VelratoCanonicalTerms.NormalizeArabic(normalizedQuestion).ToLowerInvariant()
     Dim monthNumber = 0
     ' Month-number words never carry a year, so they always get this current-year default.
     Dim yearNumber = Date.Today.Year
@@ -342,7 +342,7 @@ Public NotInheritable Class SilaDateRangeResolver
         "(?:^|\s)(?:شهر|لشهر|للشهر|الشهر)\s+([^\s]+(?:\s+[^\s]+)?)",
         RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
       If numberWordMonthMatch.Success Then
-        Dim monthWord = SilaCanonicalTerms.NormalizeArabic(numberWordMonthMatch.Groups(1).Value.Trim()).ToLowerInvariant()
+        Dim monthWord = VelratoCanonicalTerms.NormalizeArabic(numberWordMonthMatch.Groups(1).Value.Trim()).ToLowerInvariant()
         If ArabicMonthNumberWords.ContainsKey(monthWord) Then
           monthNumber = ArabicMonthNumberWords(monthWord)
           monthToken = numberWordMonthMatch.Value.Trim()
@@ -352,7 +352,7 @@ Public NotInheritable Class SilaDateRangeResolver
 
     If monthNumber = 0 Then
       For Each monthEntry In ArabicMonthNames
-        Dim monthName = SilaCanonicalTerms.NormalizeArabic(monthEntry.Key).ToLowerInvariant()
+        Dim monthName = VelratoCanonicalTerms.NormalizeArabic(monthEntry.Key).ToLowerInvariant()
         ' An empty name would leave a pattern that matches any text.
         If monthName = "" Then Continue For
         Dim monthPattern = "(?:^|\s)" & Regex.Escape(monthName) & "(?:\s*(?:سنة|عام|لعام|لسنة)?\s*((?:19|20)[0-9]{2}))?"

@@ -182,7 +182,7 @@ Public NotInheritable Class SilaDebtSmsResultPdfExporter
             Return "matched"
         End If
 
-        Dim normalized As String = SilaCanonicalTerms.NormalizeArabic(If(logRow.StatusText, "")).ToLowerInvariant()
+        Dim normalized As String = VelratoCanonicalTerms.NormalizeArabic(If(logRow.StatusText, "")).ToLowerInvariant()
 
         If normalized.Contains(B("2LHZgtmFINi62YrYsSDYtdin2YTYrQ==")) Then
             Return "balance_difference"

@@ -219,7 +219,7 @@ Public NotInheritable Class SilaDecisionValidator
     End Sub
 
     Private Shared Function NormalizeDomain(value As String, userText As String) As String
-        Dim normalized As String = SilaDomainCatalog.NormalizeDomain(value, userText)
+        Dim normalized As String = VelratoDomainCatalog.NormalizeDomain(value, userText)
         If normalized = "" Then Return "unknown"
         Return normalized
     End Function
@@ -621,7 +621,7 @@ Public NotInheritable Class SilaDecisionValidator
     Private Shared Function NormalizeDerivedItemFilterField(value As String) As String
         ' Arabic text is normalized before matching, so variant spellings reach the same case
         ' labels.
-        Select Case SilaCanonicalTerms.NormalizeArabic(If(value, "")).Trim().ToLowerInvariant()
+        Select Case VelratoCanonicalTerms.NormalizeArabic(If(value, "")).Trim().ToLowerInvariant()
             Case "reorder_needed", "low_stock", "under_reorder_level"
                 Return "reorder_needed"
             Case Else

@@ -385,7 +385,7 @@ Public NotInheritable Class SilaDeviceIdentity
     Friend Shared Function ResolveCurrent(uuid As String, bios As String, board As String, cpu As String, disk As String, macs As IEnumerable(Of String), machineGuid As String, readFailed As Boolean) As SilaDeviceIdentity
         ' This secret reader receives the machine GUID; the clone branch below composes again with
         ' the nonce instead.
-        Dim identity As SilaDeviceIdentity = Compose(uuid, bios, board, cpu, disk, macs, machineGuid, Function() SilaDeviceIdentityStore.ReadOrCreateSecret(machineGuid))
+        Dim identity As SilaDeviceIdentity = Compose(uuid, bios, board, cpu, disk, macs, machineGuid, Function() VelratoDeviceIdentityStore.ReadOrCreateSecret(machineGuid))
 
         Dim computed As String
         Dim verdict As AnchorVerdict
@@ -398,7 +398,7 @@ Public NotInheritable Class SilaDeviceIdentity
             _lastAnchorVerdict = AnchorVerdict.Unknown
 
             ' A failed read may have lost a part, so the accepted value stands in for the recomputed one.
-            stored = SilaDeviceIdentityStore.ReadAccepted()
+            stored = VelratoDeviceIdentityStore.ReadAccepted()
             ' The stored value keeps the current quality (Weak when nothing composed) and reports
             ' its parts only as STORED.
             If stored.Length > 0 Then
@@ -413,8 +413,8 @@ Public NotInheritable Class SilaDeviceIdentity
         computed = ComposeAnchor(macs, disk, uuid)
         ' The candidate reaches the store only once a value is accepted.
         _lastAnchorCandidate = computed
-        verdict = JudgeAnchor(SilaDeviceIdentityStore.ReadAnchor(), macs, disk, uuid)
-        accepted = SilaDeviceIdentityStore.ReadAccepted()
+        verdict = JudgeAnchor(VelratoDeviceIdentityStore.ReadAnchor(), macs, disk, uuid)
+        accepted = VelratoDeviceIdentityStore.ReadAccepted()
 
         ' A device that still yields the accepted value is the same device.
         If identity IsNot Nothing AndAlso accepted.Length > 0 AndAlso String.Equals(identity.Hardware, accepted, StringComparison.Ordinal) Then
@@ -428,14 +428,14 @@ Public NotInheritable Class SilaDeviceIdentity
         If verdict = AnchorVerdict.Clone Then
             ' The first detection marks the clone and rebuilds the value on the fresh secret the store
             ' returns, so the copy no longer shares the original's device value.
-            If Not SilaDeviceIdentityStore.ReadCloneDetectedAt().HasValue Then
-                Dim nonce As String = SilaDeviceIdentityStore.ResetForClone(DateTime.UtcNow)
+            If Not VelratoDeviceIdentityStore.ReadCloneDetectedAt().HasValue Then
+                Dim nonce As String = VelratoDeviceIdentityStore.ResetForClone(DateTime.UtcNow)
                 ' A nonce shorter than 32 characters is treated as a mark that was not stored: it
                 ' is logged and the value is not rebuilt.
                 If nonce.Length >= 32 Then
                     identity = Compose(uuid, bios, board, cpu, disk, macs, machineGuid, Function() nonce)
                 Else
-                    SilaActivationLog.Note("Identity", "Clone", "CLONE_MARK_NOT_PERSISTED", Nothing)
+                    VelratoActivationLog.Note("Identity", "Clone", "CLONE_MARK_NOT_PERSISTED", Nothing)
                 End If
             End If
 
@@ -450,11 +450,11 @@ Public NotInheritable Class SilaDeviceIdentity
 
         ' Once the accepted value holds this machine, the stored anchor is refreshed to the current
         ' readings.
-        accepted = SilaDeviceIdentityStore.ReadAccepted()
+        accepted = VelratoDeviceIdentityStore.ReadAccepted()
         ' Written only when it differs from the stored anchor, which avoids a store write on every
         ' start.
-        If identity IsNot Nothing AndAlso accepted.Length > 0 AndAlso String.Equals(identity.Hardware, accepted, StringComparison.Ordinal) AndAlso Not String.Equals(SilaDeviceIdentityStore.ReadAnchor(), computed, StringComparison.Ordinal) Then
-            SilaDeviceIdentityStore.WriteAnchor(computed)
+        If identity IsNot Nothing AndAlso accepted.Length > 0 AndAlso String.Equals(identity.Hardware, accepted, StringComparison.Ordinal) AndAlso Not String.Equals(VelratoDeviceIdentityStore.ReadAnchor(), computed, StringComparison.Ordinal) Then
+            VelratoDeviceIdentityStore.WriteAnchor(computed)
         End If
 
         Return identity
@@ -598,7 +598,7 @@ Public NotInheritable Class SilaDeviceIdentity
     End Function
 
     Private Shared Function InstallSecret() As String
-        Return SilaDeviceIdentityStore.ReadOrCreateSecret(Nothing)
+        Return VelratoDeviceIdentityStore.ReadOrCreateSecret(Nothing)
     End Function
 
     ''' <summary>Whether the server carries the v2 device-identity capability. Only a positive reading
@@ -654,12 +654,12 @@ Public NotInheritable Class SilaDeviceIdentity
         End If
 
         Dim accepted, alternate As String
-        If SilaDeviceIdentityStore.ReadCloneDetectedAt().HasValue Then
+        If VelratoDeviceIdentityStore.ReadCloneDetectedAt().HasValue Then
             ' After a clone mark only the fresh value goes out, so the copy cannot claim the
             ' original's accepted value or legacy fingerprint.
             Return New VelratoDeviceWire(identity.Hardware, Nothing, Nothing, FingerprintVersion, identity.Quality, True)
         Else
-            accepted = SilaDeviceIdentityStore.ReadAccepted()
+            accepted = VelratoDeviceIdentityStore.ReadAccepted()
             ' The previous value is sent only when it differs from the current one, so an
             ' unchanged device sends no alternate.
             alternate = If(Not String.IsNullOrEmpty(accepted) AndAlso Not String.Equals(accepted, identity.Hardware, StringComparison.Ordinal), accepted, Nothing)
@@ -671,13 +671,13 @@ Public NotInheritable Class SilaDeviceIdentity
         If wire IsNot Nothing AndAlso wire.Enabled Then
             ' Only an enabled wire is stored; a legacy wire leaves the accepted value, clone mark
             ' and anchor untouched.
-            SilaDeviceIdentityStore.WriteAccepted(wire.Fingerprint)
+            VelratoDeviceIdentityStore.WriteAccepted(wire.Fingerprint)
             ' An accepted v2 value clears a stale clone mark so it cannot veto a later reissue.
-            SilaDeviceIdentityStore.ClearCloneDetected()
+            VelratoDeviceIdentityStore.ClearCloneDetected()
 
             ' Only an accepted value confirms the anchor.
             If _lastAnchorCandidate IsNot Nothing Then
-                SilaDeviceIdentityStore.WriteAnchor(_lastAnchorCandidate)
+                VelratoDeviceIdentityStore.WriteAnchor(_lastAnchorCandidate)
             End If
         End If
     End Sub
@@ -685,7 +685,7 @@ Public NotInheritable Class SilaDeviceIdentity
     ''' <summary>The time (UTC) a clone was detected on this device, if any.</summary>
     Public Shared ReadOnly Property CloneDetectedAtUtc As DateTime?
         Get
-            Return SilaDeviceIdentityStore.ReadCloneDetectedAt()
+            Return VelratoDeviceIdentityStore.ReadCloneDetectedAt()
         End Get
     End Property
 
@@ -714,12 +714,12 @@ Public NotInheritable Class SilaDeviceIdentity
     Public Shared Function SupportReport() As String
         ' Calls Current(), so the first report in a process can wait on the WMI reads as well.
         Dim identity As SilaDeviceIdentity = SilaDeviceIdentity.Current()
-        Dim accepted As String = SilaDeviceIdentityStore.ReadAccepted()
-        Dim cloneMark As Nullable(Of DateTime) = SilaDeviceIdentityStore.ReadCloneDetectedAt()
+        Dim accepted As String = VelratoDeviceIdentityStore.ReadAccepted()
+        Dim cloneMark As Nullable(Of DateTime) = VelratoDeviceIdentityStore.ReadCloneDetectedAt()
 
         Dim lines As New List(Of String)()
         lines.Add("تقرير هوية الجهاز / Sila device identity report")
-        lines.Add("ثبات سر الهوية: " & SilaDeviceIdentityStore.PersistenceSummary())
+        lines.Add("ثبات سر الهوية: " & VelratoDeviceIdentityStore.PersistenceSummary())
         lines.Add("السيريال المعروض / Displayed serial: " & If(identity Is Nothing, "غير متاح / N/A", ShortValue(identity.Hardware)))
         lines.Add("إصدار البصمة / Fingerprint version: " & FingerprintVersion.ToString(Globalization.CultureInfo.InvariantCulture))
         lines.Add("الجودة / Quality: " & If(identity Is Nothing, "-", identity.Quality))
@@ -747,7 +747,7 @@ Public NotInheritable Class SilaDeviceIdentity
     ''' <summary>The accepted device value, or the legacy fingerprint when no value has ever been
     ''' accepted.</summary>
     Public Shared Function AcceptedOr(legacyFingerprint As String) As String
-        Dim accepted As String = SilaDeviceIdentityStore.ReadAccepted()
+        Dim accepted As String = VelratoDeviceIdentityStore.ReadAccepted()
         If Not String.IsNullOrEmpty(accepted) Then
             Return accepted
         End If

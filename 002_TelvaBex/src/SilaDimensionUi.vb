@@ -24,7 +24,7 @@ Public NotInheritable Class SilaDimensionUi
     End Sub
 
     Public Shared Function ProjectsEnabled() As Boolean
-        Return SilaProjectSettings.IsEnabledCached()
+        Return VelratoProjectSettings.IsEnabledCached()
     End Function
 
     ' The project field stays visible but is read-only unless the user holds ChangeProject.
@@ -204,7 +204,7 @@ Public NotInheritable Class SilaDimensionUi
     ''' on and the account is a profit-and-loss account.</summary>
     Public Shared Function ProjectRequiredFor(treeId As Long) As Boolean
         ' An account id of 0 or less never requires a project.
-        If treeId <= 0 OrElse Not SilaProjectSettings.IsRequiredCached() Then Return False
+        If treeId <= 0 OrElse Not VelratoProjectSettings.IsRequiredCached() Then Return False
         Return SilaAccountClassService.IsProfitAndLossAccount(treeId)
     End Function
 
@@ -220,7 +220,7 @@ Public NotInheritable Class SilaDimensionUi
     Public Shared Function EnsureRequiredProjectForAny(treeIds As IEnumerable(Of Long), idEdit As Control, nameEdit As Control, Optional itemIdEdit As Control = Nothing) As Boolean
         ' An empty or missing list, or the setting being off, never blocks the save. The loop
         ' stops at the first account that needs a project, so the user is asked at most once.
-        If treeIds Is Nothing OrElse Not SilaProjectSettings.IsRequiredCached() Then Return True
+        If treeIds Is Nothing OrElse Not VelratoProjectSettings.IsRequiredCached() Then Return True
         For Each treeId In treeIds
             If ProjectRequiredFor(treeId) Then Return EnsureProjectChosen(idEdit, nameEdit, itemIdEdit)
         Next
@@ -252,8 +252,8 @@ Public NotInheritable Class SilaDimensionUi
     ''' is marked so it is not asked again. Returns False when the save must be cancelled.</summary>
     Public Shared Function ConfirmProjectBudget(owner As IWin32Window, alert As VelratoProjectBudgetAlert, cs As String) As Boolean
         If alert Is Nothing OrElse Not alert.NeedsAttention Then Return True
-        Dim plannedText = SilaProjectStatementService.Amount(alert.Planned)
-        Dim actualText = SilaProjectStatementService.Amount(alert.ActualAfter)
+        Dim plannedText = VelratoProjectStatementService.Amount(alert.Planned)
+        Dim actualText = VelratoProjectStatementService.Amount(alert.ActualAfter)
         ' A blocking alert asks for confirmation only after the SkipProjectBudget permission
         ' check has passed.
         If alert.Block Then
@@ -305,7 +305,7 @@ Public NotInheritable Class SilaDimensionUi
         ' When no connection string can be resolved, the budget test is skipped and the save
         ' is allowed.
         Try
-            cs = SilaFinancialStatementsSchemaService.ResolveConnectionString("")
+            cs = VelratoFinancialStatementsSchemaService.ResolveConnectionString("")
         Catch
             Return True
         End Try
@@ -325,7 +325,7 @@ Public NotInheritable Class SilaDimensionUi
     Public Shared Function ProjectItemsReady() As Boolean
         Dim cs As String
         Try
-            cs = SilaFinancialStatementsSchemaService.ResolveConnectionString("")
+            cs = VelratoFinancialStatementsSchemaService.ResolveConnectionString("")
         Catch
             ' A failed resolve returns False without touching the cache.
             Return False
@@ -399,7 +399,7 @@ Public NotInheritable Class SilaDimensionUi
         If idEdit Is Nothing OrElse nameEdit Is Nothing Then Return True
         If SilaDimensionTags.ToId(idEdit.Text) > 0 Then Return True
         ' Unlike EnsureRequiredProjectFor, only the setting is checked here, not the account.
-        If Not SilaProjectSettings.IsRequiredCached() Then Return True
+        If Not VelratoProjectSettings.IsRequiredCached() Then Return True
         If nameEdit.Enabled AndAlso CanChangeProject() Then
             PickProject(idEdit, nameEdit)
             If SilaDimensionTags.ToId(idEdit.Text) > 0 Then Return True
@@ -452,15 +452,15 @@ Public NotInheritable Class SilaDimensionUi
                                              ' The mark set here is consumed by the Click handler
                                              ' below. That way the same press clears the field
                                              ' without also opening the picker.
-                                             If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-                                                 SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+                                             If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+                                                 VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
                                                  ClearProject(idEdit, nameEdit)
                                              Else
                                                  PickProject(idEdit, nameEdit)
                                              End If
                                          End Sub
         AddHandler nameEdit.Click, Sub(sender, e)
-                                       If Not SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+                                       If Not VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
                                            PickProject(idEdit, nameEdit)
                                        End If
                                    End Sub
@@ -507,7 +507,7 @@ Public NotInheritable Class SilaDimensionUi
         Dim suggestedId As Long = 0
         Dim suggestedName As String = ""
         Try
-            Dim dt = SilaReadOnlyDataLoader.ExecuteDataTable("SELECT ISNULL(p.DefaultTreeCostID,0) AS TreeCostID, ISNULL(c.TreeCostName,N'') AS TreeCostName FROM TblProject p LEFT JOIN TblTreeCost c ON c.TreeCostID=p.DefaultTreeCostID WHERE p.ProjectID=" & projectId.ToString(CultureInfo.InvariantCulture), 30)
+            Dim dt = VelratoReadOnlyDataLoader.ExecuteDataTable("SELECT ISNULL(p.DefaultTreeCostID,0) AS TreeCostID, ISNULL(c.TreeCostName,N'') AS TreeCostName FROM TblProject p LEFT JOIN TblTreeCost c ON c.TreeCostID=p.DefaultTreeCostID WHERE p.ProjectID=" & projectId.ToString(CultureInfo.InvariantCulture), 30)
             If dt Is Nothing OrElse dt.Rows.Count = 0 Then Return
             suggestedId = SilaDimensionTags.ToId(dt.Rows(0)("TreeCostID"))
             suggestedName = Convert.ToString(dt.Rows(0)("TreeCostName"), CultureInfo.InvariantCulture)
@@ -578,15 +578,15 @@ Public NotInheritable Class SilaDimensionUi
         If Not WiredFilters.TryGetValue(nameEdit, wiredId) Then
             WiredFilters.Add(nameEdit, idEdit)
             AddHandler nameEdit.ButtonClick, Sub(sender, e)
-                                                 If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-                                                     SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+                                                 If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+                                                     VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
                                                      ResetDocumentBranch(idEdit, nameEdit)
                                                  Else
                                                      PickBranch(idEdit, nameEdit)
                                                  End If
                                              End Sub
             AddHandler nameEdit.Click, Sub(sender, e)
-                                           If Not SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then PickBranch(idEdit, nameEdit)
+                                           If Not VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then PickBranch(idEdit, nameEdit)
                                        End Sub
             AddHandler idEdit.TextChanged, Sub(sender, e)
                                                ' On any change of the ID edit its display name is
@@ -627,7 +627,7 @@ Public NotInheritable Class SilaDimensionUi
         If idEdit Is Nothing OrElse nameEdit Is Nothing Then Return
         If SilaBranchSession.Active() Then
             ' sheetBranchId is used only when booking to it is allowed; otherwise 0 is passed.
-            Dim defaultBranchId = SilaBranchSession.DocumentDefaultBranch(If(SilaBranchScope.BookAllowed(sheetBranchId), sheetBranchId, 0))
+            Dim defaultBranchId = SilaBranchSession.DocumentDefaultBranch(If(VelratoBranchScope.BookAllowed(sheetBranchId), sheetBranchId, 0))
             idEdit.Text = defaultBranchId.ToString(CultureInfo.InvariantCulture)
             nameEdit.Text = If(defaultBranchId = TelvaBexModule.CurrentBranchID, TelvaBexModule.CurrentBranchName, BranchName(defaultBranchId))
         Else
@@ -658,15 +658,15 @@ Public NotInheritable Class SilaDimensionUi
         If WiredFilters.TryGetValue(nameEdit, wiredId) Then Return True
         WiredFilters.Add(nameEdit, idEdit)
         AddHandler nameEdit.ButtonClick, Sub(sender, e)
-                                             If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-                                                 SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+                                             If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+                                                 VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
                                                  ClearBranchFilter(idEdit, nameEdit, scopedList)
                                              Else
                                                  PickReportBranch(idEdit, nameEdit)
                                              End If
                                          End Sub
         AddHandler nameEdit.Click, Sub(sender, e)
-                                       If Not SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
+                                       If Not VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then
                                            PickReportBranch(idEdit, nameEdit)
                                        End If
                                    End Sub
@@ -752,7 +752,7 @@ Public NotInheritable Class SilaDimensionUi
         Using f As New FrmBranch
             f.FormBorderStyle = FormBorderStyle.FixedToolWindow
             ' Unlike PickBranch, this picker lists only the branches the scope allows.
-            f.PickerFilterIds = SilaBranchScope.AllowedForPicker()
+            f.PickerFilterIds = VelratoBranchScope.AllowedForPicker()
             f.ShowDialog()
             If f.ReturnedNo = 0 Then Return False
             idEdit.Text = f.ReturnedNo.ToString(CultureInfo.InvariantCulture)

@@ -58,7 +58,7 @@ Public NotInheritable Class SilaDocumentClassification
     End Function
 
     Public Shared Function IsRestrictedSession() As Boolean
-        Return SilaDocumentClassificationRuntime.IsBound
+        Return VelratoDocumentClassificationRuntime.IsBound
     End Function
 
     Private Sub New()
@@ -134,7 +134,7 @@ Friend NotInheritable Class SilaDocumentClassificationSession
     End Sub
 
     Friend Shared Function BindCurrent(ByVal source As String) As String
-        Dim userNumber = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim userNumber = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         If userNumber < 0 OrElse String.IsNullOrWhiteSpace(source) Then _
             Throw New UnauthorizedAccessException("تعذر تحديد جلسة المستخدم.")
         If Not IsCurrentCompany(source) Then Throw (New UnauthorizedAccessException("تغيرت الشركة أثناء تجهيز الصلاحيات."))
@@ -144,7 +144,7 @@ Friend NotInheritable Class SilaDocumentClassificationSession
         Dim root = SilaDocumentClassification.CurrentClearance()
         ' If the company, the user or the permission generation changed while clearance was being
         ' read, the result may be stale, so binding is refused.
-        If Not IsCurrentCompany(source) OrElse userNumber <> SilaWorkspaceAuthorizationService.CurrentUserNumber() OrElse generation <> SilaPermissionEvaluator.GenerationForReader(source, userNumber) Then
+        If Not IsCurrentCompany(source) OrElse userNumber <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() OrElse generation <> SilaPermissionEvaluator.GenerationForReader(source, userNumber) Then
             Throw New DBConcurrencyException("تغيرت الصلاحيات أثناء تجهيز المستندات. أعد تسجيل الدخول.")
         End If
         Return Create(source, userNumber, root, generation)
@@ -210,7 +210,7 @@ Friend NotInheritable Class SilaDocumentClassificationSession
                 End Using
                 ' This is checked again before commit, so a user or company switch during the
                 ' write rolls everything back.
-                If requireCurrentActor AndAlso (actor <> SilaWorkspaceAuthorizationService.CurrentUserNumber() OrElse Not IsCurrentCompany(source)) Then _
+                If requireCurrentActor AndAlso (actor <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() OrElse Not IsCurrentCompany(source)) Then _
                     Throw New DBConcurrencyException("تغيرت جلسة المستخدم أثناء تجهيز المستندات.")
                 transaction.Commit()
             End Using
@@ -238,7 +238,7 @@ Friend NotInheritable Class SilaDocumentClassificationSession
               command = New SqlCommand("SELECT COUNT(*) FROM dbo.TblDocumentClassificationSession WHERE SessionID=@id AND UserNo=@user AND Del=0 AND PermissionGeneration<>N'INVALID' AND ExpiresUtc>DATEADD(minute,10,SYSUTCDATETIME());", connection)
             connection.Open()
             command.Parameters.Add("@id", SqlDbType.UniqueIdentifier).Value = id
-            command.Parameters.Add("@user", SqlDbType.BigInt).Value = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+            command.Parameters.Add("@user", SqlDbType.BigInt).Value = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
             Return Convert.ToInt32(command.ExecuteScalar(), CultureInfo.InvariantCulture) <> 1
         End Using
     End Function

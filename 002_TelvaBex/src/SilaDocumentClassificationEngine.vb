@@ -72,16 +72,16 @@ Friend NotInheritable Class SilaDocumentClassificationEngine
                 number.Number = 1205 OrElse number.Message.Contains("SILA_CLASSIFICATION_SCHEMA_BUSY")
             ' Only failures set LastFailure; a later success does not clear it.
             LastFailure = number
-            SilaFailureDiagnostics.Capture(number, "DocumentPrivacy.Engage", "", Nothing)
+            VelratoFailureDiagnostics.Capture(number, "DocumentPrivacy.Engage", "", Nothing)
             Return LockedRetryReason
         Catch permission As SqlException When permission.Number = 229 OrElse permission.Number = 262 OrElse
                 permission.Number = 15247 OrElse permission.Number = 300
             LastFailure = permission
-            SilaFailureDiagnostics.Capture(permission, "DocumentPrivacy.Engage", "", Nothing)
+            VelratoFailureDiagnostics.Capture(permission, "DocumentPrivacy.Engage", "", Nothing)
             Return RightsReason
         Catch ex As Exception
             LastFailure = ex
-            SilaFailureDiagnostics.Capture(ex, "DocumentPrivacy.Engage", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "DocumentPrivacy.Engage", "", Nothing)
             Return GeneralReason
         End Try
     End Function

@@ -44,7 +44,7 @@ Public NotInheritable Class SilaDocumentLinkService
         Dim executable As Func(Of String, Boolean) = If(canExecute, New Func(Of String, Boolean)(AddressOf SilaOrderWorkflowHost.CanExecute))
         ' The company-wide switch is checked before any row is validated. When it is off, the
         ' result is WorkflowOff rather than Refused.
-        If Not SilaOrderWorkflowSettings.Read(connection, transaction).Enabled Then
+        If Not VelratoOrderWorkflowSettings.Read(connection, transaction).Enabled Then
             result.Outcome = SilaDocumentLinkOutcome.WorkflowOff
             result.Problems.Add("دورة الأوامر غير مفعّلة لهذه الشركة؛ لم يُكتب أي ربط.")
             Return result
@@ -79,7 +79,7 @@ Public NotInheritable Class SilaDocumentLinkService
             Function(sheetId As Long)
                 Dim config As SilaOrderWorkflowBook = Nothing
                 If Not cache.TryGetValue(sheetId, config) Then
-                    config = SilaOrderWorkflowSettings.ReadBook(connection, transaction, sheetId)
+                    config = VelratoOrderWorkflowSettings.ReadBook(connection, transaction, sheetId)
                     cache(sheetId) = config
                 End If
                 Return config
@@ -96,7 +96,7 @@ Public NotInheritable Class SilaDocumentLinkService
                 result.Problems.Clear()
                 result.Problems.Add("أحد الدفترين خارج دورة الأوامر؛ لم يُكتب أي ربط.")
                 Return result
-            ElseIf Not SilaOrderWorkflowChain.IsValidPair(sourceBook.BookType, targetBook.BookType, row.Kind) Then
+            ElseIf Not VelratoOrderWorkflowChain.IsValidPair(sourceBook.BookType, targetBook.BookType, row.Kind) Then
                 result.Problems.Add("لا يمكن ربط هذا النوع من المستندات بهذا الأمر.")
             End If
         Next
@@ -111,7 +111,7 @@ Public NotInheritable Class SilaDocumentLinkService
                 Dim orderState = SilaOrderWorkflowSql.ToInt(order("OrderState"))
                 ' Draft blocks only sources whose book is an order type. Closed and Canceled block
                 ' any source.
-                If SilaOrderWorkflowChain.IsOrderType(book(source.DocType).BookType) AndAlso orderState = CInt(SilaOrderWorkflowState.Draft) Then
+                If VelratoOrderWorkflowChain.IsOrderType(book(source.DocType).BookType) AndAlso orderState = CInt(SilaOrderWorkflowState.Draft) Then
                     result.Problems.Add("الأمر لم يُؤكَّد بعد؛ أكّد الأمر أولًا.")
                 End If
                 If orderState = CInt(SilaOrderWorkflowState.Closed) Then
@@ -209,8 +209,8 @@ Public NotInheritable Class SilaDocumentLinkService
                 End If
                 ' The target book's sign decides direction: positive books add to progress and
                 ' negative books return. A sign of zero counts in neither sum.
-                Dim addHere = group.Where(Function(item) SilaOrderWorkflowChain.Sign(book(item.TargetDocType).BookType) > 0).Sum(Function(item) item.Qty)
-                Dim returned = group.Where(Function(item) SilaOrderWorkflowChain.Sign(book(item.TargetDocType).BookType) < 0).Sum(Function(item) item.Qty)
+                Dim addHere = group.Where(Function(item) VelratoOrderWorkflowChain.Sign(book(item.TargetDocType).BookType) > 0).Sum(Function(item) item.Qty)
+                Dim returned = group.Where(Function(item) VelratoOrderWorkflowChain.Sign(book(item.TargetDocType).BookType) < 0).Sum(Function(item) item.Qty)
                 Dim lineLabel = (If(source.ItemName, String.Empty)).Trim()
                 Select Case group.Key.Kind
                     Case SilaDocumentLinkKind.Fulfil

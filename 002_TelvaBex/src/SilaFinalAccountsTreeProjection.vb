@@ -405,14 +405,14 @@ Friend NotInheritable Class SilaFinalAccountsTreeProjection
         ''' <returns>The natural debit or credit side of the root.</returns>
         Private Function DecideRootSide(rootId As Long, name As String) As SilaFinalAccountsSide
             ' Prefer the side of the root category.
-            Select Case SilaAccountClassifier.RootSide(name)
+            Select Case VelratoAccountClassifier.RootSide(name)
                 ' The category side is checked first. Keyword, nature flags and balance
                 ' inference are only reached when RootSide returns none of these values.
                 Case "asset", "expense", "manufacturing" : Return SilaFinalAccountsSide.Debit
                 Case "liability", "equity", "income" : Return SilaFinalAccountsSide.Credit
             End Select
 
-            Dim code = SilaAccountClassifier.KeywordCode(name)
+            Dim code = VelratoAccountClassifier.KeywordCode(name)
             If code.Length > 0 Then
                 Return If(CreditClasses.Contains(code),
                           SilaFinalAccountsSide.Credit, SilaFinalAccountsSide.Debit)

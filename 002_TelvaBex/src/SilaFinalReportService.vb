@@ -66,7 +66,7 @@ Public NotInheritable Class SilaFinalReportService
         ' used directly, candidates produce a picker, and no match ends the request with a message
         ' rather than running it unfiltered.
         If draft.CostCenterText <> "" AndAlso draft.CostCenterId <= 0 Then
-            Dim costCenterResolution = SilaCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = draft.CostCenterText}, logContext)
+            Dim costCenterResolution = VelratoCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = draft.CostCenterText}, logContext)
             If costCenterResolution IsNot Nothing AndAlso costCenterResolution.IsResolved Then
                 draft.CostCenterId = costCenterResolution.ResolvedEntity.Id.Value
                 draft.CostCenterName = If(costCenterResolution.ResolvedEntity.Name, "")
@@ -85,7 +85,7 @@ Public NotInheritable Class SilaFinalReportService
     End Function
 
     Public Shared Function LooksLikeFinalReportRequest(text As String) As Boolean
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
         If normalized = "" Then Return False
 
         ' Some phrases accepted here have no match in DetectReportType. Such requests reach the
@@ -169,7 +169,7 @@ Public NotInheritable Class SilaFinalReportService
         End If
 
         If normalizedType = EntityCostCenter Then
-            Dim entity = SilaCostCenterResolver.LookupById(entityId, logContext)
+            Dim entity = VelratoCostCenterResolver.LookupById(entityId, logContext)
             If entity Is Nothing OrElse Not entity.Id.HasValue Then
                 Return SilaProcessResult.CreateFailure("مركز التكلفة المحدد لم يعد صالحاً.", "")
             End If
@@ -215,7 +215,7 @@ Public NotInheritable Class SilaFinalReportService
     ''' wins over profit and loss, and profit and loss wins over the balance sheet.
     ''' </summary>
     Private Shared Function DetectReportType(text As String, logContext As SilaAiLogContext) As String
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
 
         If ContainsAny(normalized, New String() {"حساب المتاجره", "حساب المتاجرة", "المتاجره", "المتاجرة"}) Then
             Return "final_trading_account"
@@ -274,7 +274,7 @@ Public NotInheritable Class SilaFinalReportService
         }
         SilaAiSessionStore.SavePendingPlan(pending)
 
-        Dim keyboard = SilaTelegramInlinePicker.BuildPicker(pending.SessionId, EntityReportType, options, logContext)
+        Dim keyboard = VelratoTelegramInlinePicker.BuildPicker(pending.SessionId, EntityReportType, options, logContext)
         Return SilaProcessResult.CreateNeedUserPick("اختر نوع التقرير الختامي:", keyboard, pending)
     End Function
 
@@ -308,7 +308,7 @@ Public NotInheritable Class SilaFinalReportService
         }
         SilaAiSessionStore.SavePendingPlan(pending)
 
-        Dim keyboard = SilaTelegramInlinePicker.BuildPicker(pending.SessionId, EntityCostCenter, options, logContext)
+        Dim keyboard = VelratoTelegramInlinePicker.BuildPicker(pending.SessionId, EntityCostCenter, options, logContext)
         Return SilaProcessResult.CreateNeedUserPick("اختر مركز تكلفة التقرير الختامي:", keyboard, pending)
     End Function
 
@@ -1173,7 +1173,7 @@ Public NotInheritable Class SilaFinalReportService
     End Function
 
     Private Shared Function ExtractUntilDate(text As String) As String
-        Dim normalized = SilaCanonicalTerms.NormalizeDigitsToWestern(If(text, ""))
+        Dim normalized = VelratoCanonicalTerms.NormalizeDigitsToWestern(If(text, ""))
         Dim pattern As String = "(?:حتى|لغاية|الى|إلى)\s+([0-9]{4}[-/\.][0-9]{1,2}[-/\.][0-9]{1,2}|[0-9]{1,2}[-/\.][0-9]{1,2}[-/\.][0-9]{4})"
         Dim match = Regex.Match(normalized, pattern, RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
         If Not match.Success Then Return ""
@@ -1367,7 +1367,7 @@ Public NotInheritable Class SilaFinalReportService
     End Function
 
     Private Shared Function ParseMoney(value As String) As Decimal
-        Dim normalized = SilaCanonicalTerms.NormalizeDigitsToWestern(If(value, "")).Trim()
+        Dim normalized = VelratoCanonicalTerms.NormalizeDigitsToWestern(If(value, "")).Trim()
         If normalized = "" Then Return 0D
 
         ' Arabic and Latin thousands separators are removed before parsing. Invariant culture is
@@ -1438,7 +1438,7 @@ Public NotInheritable Class SilaFinalReportService
         Dim result As VelratoNativeFinalReportResult
         Using SilaReportStudioService.EnterActor(context)
             SilaReportStudioService.DemandCurrentAuthority(context)
-            If Not context.ReportAllowed("BarFinalReport") OrElse Not SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then
+            If Not context.ReportAllowed("BarFinalReport") OrElse Not VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then
                 Throw New UnauthorizedAccessException("لا توجد صلاحية الحسابات الختامية والمبالغ.")
             End If
             ' A user locked to a cost center always reads that center. Any other explicit center

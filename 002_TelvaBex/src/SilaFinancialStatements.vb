@@ -37,11 +37,11 @@ Public NotInheritable Class SilaFinancialStatementsPrintService
          Dim fromDate As Date = Convert.ToDateTime(periodRow("FromDate"))
          Dim toDate As Date = Convert.ToDateTime(periodRow("ToDate"))
          Dim profile As SilaFinancialReportingProfile = CType(Convert.ToInt32(periodRow("FrameworkCode")), SilaFinancialReportingProfile)
-         report.ConfigureHeader(If(SysCompanyName, ""), Convert.ToString(periodRow("PeriodName")), fromDate, toDate, SilaFinancialStatementsSchemaService.ProfileCaption(profile), isDraft)
+         report.ConfigureHeader(If(SysCompanyName, ""), Convert.ToString(periodRow("PeriodName")), fromDate, toDate, VelratoFinancialStatementsSchemaService.ProfileCaption(profile), isDraft)
          ' A failure reading branch info is swallowed so the report still prints without the
          ' company block.
          Try
-            Dim infoTable As DataTable = SilaBranchInfoProvider.ReadInfo(Nothing)
+            Dim infoTable As DataTable = VelratoBranchInfoProvider.ReadInfo(Nothing)
             If infoTable IsNot Nothing AndAlso infoTable.Rows.Count > 0 Then
                ' Each column is checked before it is read, so a missing column gives a blank line
                ' instead of an exception.

@@ -27,7 +27,7 @@ Friend NotInheritable Class SilaFinancialStatementsScopedRead
                     Using cm As New SqlCommand(ScopeSnapshotSql, cn)
                         Using da As New SqlDataAdapter(cm)
                             cm.Parameters.Add("@actor", SqlDbType.BigInt).Value =
-                                SilaWorkspaceAuthorizationService.CurrentUserNumber()
+                                VelratoWorkspaceAuthorizationService.CurrentUserNumber()
                             da.Fill(data)
                         End Using
                     End Using
@@ -56,7 +56,7 @@ Friend NotInheritable Class SilaFinancialStatementsScopedRead
                 End Using
             End Using
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "FinancialScopedRead.CaptureScope", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "FinancialScopedRead.CaptureScope", "", Nothing)
             Return FailedScope(source, "تعذر التقاط نطاق الفروع للقوائم المالية.")
         End Try
     End Function
@@ -223,7 +223,7 @@ Friend NotInheritable Class SilaFinancialStatementsScopedRead
             Return New SilaFinancialScopedReadResult(
                 SilaFinancialReadState.Complete, "", "", scope.Label, package)
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "FinancialScopedRead.ReadDraft", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "FinancialScopedRead.ReadDraft", "", Nothing)
             Return New SilaFinancialScopedReadResult(
                 SilaFinancialReadState.Unavailable, "SCOPED_READ_FAILED",
                 "تعذر قراءة القوائم المالية للفرع: " & ex.Message, scope.Label, Nothing)
@@ -320,7 +320,7 @@ Friend NotInheritable Class SilaFinancialStatementsScopedRead
             Return New SilaFinancialScopedReadResult(
                 SilaFinancialReadState.Complete, "", "", scope.Label, package)
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "FinancialScopedRead.ReadDraftReadOnly", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "FinancialScopedRead.ReadDraftReadOnly", "", Nothing)
             Return New SilaFinancialScopedReadResult(
                 SilaFinancialReadState.Unavailable, "SCOPED_READ_FAILED",
                 "تعذر قراءة القوائم المالية للفرع: " & ex.Message, scope.Label, Nothing)

@@ -51,7 +51,7 @@ Partial Public NotInheritable Class SilaFinancialStatementsService
         If String.IsNullOrWhiteSpace(sourceDatabase) Then Return SilaFinancialOperationResult.Fail("حدد قاعدة بيانات السنة السابقة.")
         If sourceFromDate.Date > sourceToDate.Date Then Return SilaFinancialOperationResult.Fail("نطاق فترة المقارنة غير صحيح.")
 
-        Dim targetRow As DataRow = SilaFinancialStatementsSchemaService.GetPeriod(targetPeriodID, Nothing)
+        Dim targetRow As DataRow = VelratoFinancialStatementsSchemaService.GetPeriod(targetPeriodID, Nothing)
         If targetRow Is Nothing Then Return SilaFinancialOperationResult.Fail("الفترة الحالية غير موجودة.")
 
         Try
@@ -161,10 +161,10 @@ VALUES (@JournalLineID,@MovementCode,@MovementNote,@UserID,CAST(GETDATE() AS dat
         ' Cash flow details are rebuilt by the cash flow builder, but only when the source is the
         ' current database. Any other source goes through the account mapping path below.
         If String.Equals(statementCode, "CASHFLOW", StringComparison.OrdinalIgnoreCase) AndAlso SameDatabase(sourceConnection, CurrentConnectionString()) Then
-            Dim cashFlow As SilaCashFlowBuildResult = If(
+            Dim cashFlow As VelratoCashFlowBuildResult = If(
                 scope IsNot Nothing AndAlso scope.IsBranchScoped,
-                SilaCashFlowService.Build(request.FromDate, request.ToDate, sourceConnection, scope),
-                SilaCashFlowService.Build(request.FromDate, request.ToDate))
+                VelratoCashFlowService.Build(request.FromDate, request.ToDate, sourceConnection, scope),
+                VelratoCashFlowService.Build(request.FromDate, request.ToDate))
             Return cashFlow.GetDetails(lineKey)
         End If
 
@@ -298,7 +298,7 @@ WHERE q.TreeID IN (" & NumericList(treeIDs) & ") AND " & dateFilter & ActiveJour
         ' ADO.NET SqlParameter can belong to only one parameter collection at a time.
         If SilaDocumentClassification.IsRestrictedSession() Then
             Dim originalTable As DataTable = ExecuteTable(
-                SilaDocumentClassificationRuntime.DisplaySource(sourceConnection),
+                VelratoDocumentClassificationRuntime.DisplaySource(sourceConnection),
                 sql,
                 parameters.Select(Function(p) CType(CType(p, ICloneable).Clone(), SqlParameter)).ToArray())
             ' The complete table is only needed for the difference, so it is disposed here, while
@@ -351,7 +351,7 @@ WHERE q.TreeID IN (" & NumericList(treeIDs) & ") AND " & dateFilter & ActiveJour
         ' If the linked period cannot be found, both comparative dates stay empty and the shifted
         ' year is not used.
         If comparativePeriodID <> 0 Then
-            Dim comparativePeriod As DataRow = SilaFinancialStatementsSchemaService.GetPeriod(comparativePeriodID, Nothing)
+            Dim comparativePeriod As DataRow = VelratoFinancialStatementsSchemaService.GetPeriod(comparativePeriodID, Nothing)
             If comparativePeriod IsNot Nothing Then
                 request.ComparativeFromDate = SafeDate(comparativePeriod("FromDate"))
                 request.ComparativeToDate = SafeDate(comparativePeriod("ToDate"))
@@ -371,11 +371,11 @@ WHERE q.TreeID IN (" & NumericList(treeIDs) & ") AND " & dateFilter & ActiveJour
     Private Shared Function TryLoadImportedComparative(ByVal periodID As Long) As ImportedComparativeSnapshot
         If periodID = 0 Then Return Nothing
         Try
-            Dim currentPeriod As DataRow = SilaFinancialStatementsSchemaService.GetPeriod(periodID, Nothing)
+            Dim currentPeriod As DataRow = VelratoFinancialStatementsSchemaService.GetPeriod(periodID, Nothing)
             If currentPeriod Is Nothing Then Return Nothing
             Dim comparativePeriodID As Long = SafeLong(currentPeriod("ComparativePeriodID"))
             If comparativePeriodID = 0 Then Return Nothing
-            Dim comparativePeriod As DataRow = SilaFinancialStatementsSchemaService.GetPeriod(comparativePeriodID, Nothing)
+            Dim comparativePeriod As DataRow = VelratoFinancialStatementsSchemaService.GetPeriod(comparativePeriodID, Nothing)
             If comparativePeriod Is Nothing OrElse Not SafeBoolean(comparativePeriod("IsImported")) Then Return Nothing
             Dim issueID As Long = SafeLong(ExecuteScalar(
                 CurrentConnectionString(),

@@ -70,7 +70,7 @@ Partial Public NotInheritable Class SilaFinancialStatementsService
                         versionCommand.Parameters.Add("@PeriodID", SqlDbType.BigInt).Value = periodID
                         versionNo = Convert.ToInt32(versionCommand.ExecuteScalar())
                     End Using
-                    Dim period As DataRow = SilaFinancialStatementsSchemaService.GetPeriod(periodID, Nothing)
+                    Dim period As DataRow = VelratoFinancialStatementsSchemaService.GetPeriod(periodID, Nothing)
                     ' A missing period is detected before any insert, so the rollback discards
                     ' only the version read.
                     If period Is Nothing Then

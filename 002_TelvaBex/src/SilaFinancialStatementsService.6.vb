@@ -176,7 +176,7 @@ Partial Public NotInheritable Class SilaFinancialStatementsService
     End Function
 
     Private Shared Function CurrentConnectionString() As String
-        Return SilaFinancialStatementsSchemaService.ResolveConnectionString(Nothing)
+        Return VelratoFinancialStatementsSchemaService.ResolveConnectionString(Nothing)
     End Function
 
     Private Shared Function TableExists(connectionString As String, tableName As String) As Boolean

@@ -45,7 +45,7 @@ Partial Public NotInheritable Class SilaFinancialStatementsService
 
         Dim defaultConnectionString As String
         Try
-            defaultConnectionString = SilaFinancialStatementsSchemaService.ResolveConnectionString(Nothing)
+            defaultConnectionString = VelratoFinancialStatementsSchemaService.ResolveConnectionString(Nothing)
         Catch ex As Exception
             defaultConnectionString = If(request.ConnectionString, "")
         End Try
@@ -59,7 +59,7 @@ Partial Public NotInheritable Class SilaFinancialStatementsService
         End If
 
         If allowSchemaSetup Then
-            Dim schemaError As String = SilaFinancialStatementsSchemaService.EnsureSchema(mappingConnectionString)
+            Dim schemaError As String = VelratoFinancialStatementsSchemaService.EnsureSchema(mappingConnectionString)
             If schemaError <> "" Then
                 AddDiagnostic(result, "Error", "SCHEMA", "PACKAGE", "تعذر تجهيز جداول القوائم المالية: " & schemaError, 0, "", 0D, 0, 0)
                 FinishValidation(result)
@@ -89,7 +89,7 @@ Partial Public NotInheritable Class SilaFinancialStatementsService
             Dim resolved As New Dictionary(Of Long, ResolvedMap)()
             Dim figures As Dictionary(Of Long, AccountFigures) = LoadAccountFigures(connectionString, currentRequest, accounts.Keys, scope)
             Dim lineDefinitions As Dictionary(Of String, LineDefinition) = LoadLineDefinitions(mappingConnectionString, currentRequest.Profile)
-            Dim finalAccountsReference As SilaLegacyFinalAccountsReference = SilaFinancialStatementsInternalTestService.BuildReference(currentRequest, connectionString, scope)
+            Dim finalAccountsReference As SilaLegacyFinalAccountsReference = VelratoFinancialStatementsInternalTestService.BuildReference(currentRequest, connectionString, scope)
 
             ValidateExternalAccountLinks(result, connectionString, mappingConnectionString, accounts, figures)
 
@@ -103,7 +103,7 @@ Partial Public NotInheritable Class SilaFinancialStatementsService
             BuildEquity(result, currentRequest, connectionString, accounts, maps, resolved, figures, performanceTotals, positionTotals, scope)
             BuildCashFlows(result, currentRequest, connectionString, mappingConnectionString, positionTotals, allowSchemaSetup, scope)
             BuildNotes(result, currentRequest, mappingConnectionString, accounts, maps, resolved, figures, allowSchemaSetup)
-            SilaFinancialStatementsInternalTestService.RunAndAppendDiagnostics(result, currentRequest, connectionString, mappingConnectionString, finalAccountsReference, scope)
+            VelratoFinancialStatementsInternalTestService.RunAndAppendDiagnostics(result, currentRequest, connectionString, mappingConnectionString, finalAccountsReference, scope)
             If importedComparative Is Nothing Then
                 ValidateComparisonAvailability(result, currentRequest, connectionString, scope)
             Else
@@ -122,7 +122,7 @@ Partial Public NotInheritable Class SilaFinancialStatementsService
     End Function
 
     Public Shared Function BuildDraft(ByVal periodID As Long) As SilaFinancialStatementPackageResult
-        If SilaFinancialStatementsSchemaService.GetPeriod(periodID, Nothing) Is Nothing Then
+        If VelratoFinancialStatementsSchemaService.GetPeriod(periodID, Nothing) Is Nothing Then
             Dim missingResult As New SilaFinancialStatementPackageResult()
             AddDiagnostic(missingResult, "Error", "PERIOD_NOT_FOUND", "PACKAGE", "الفترة المالية غير موجودة.", 0, "", 0D, 0, 0)
             FinishValidation(missingResult)
@@ -133,14 +133,14 @@ Partial Public NotInheritable Class SilaFinancialStatementsService
     End Function
 
     Public Shared Function GetRequestForPeriod(ByVal periodID As Long) As SilaFinancialStatementRequest
-        Dim period As DataRow = SilaFinancialStatementsSchemaService.GetPeriod(periodID, Nothing)
+        Dim period As DataRow = VelratoFinancialStatementsSchemaService.GetPeriod(periodID, Nothing)
         If period Is Nothing Then Return Nothing
         Return RequestFromPeriod(period)
     End Function
 
     Friend Shared Function GetRequestForPeriod(ByVal periodID As Long,
                                                ByVal connectionString As String) As SilaFinancialStatementRequest
-        Dim period As DataRow = SilaFinancialStatementsSchemaService.GetPeriod(periodID, connectionString)
+        Dim period As DataRow = VelratoFinancialStatementsSchemaService.GetPeriod(periodID, connectionString)
         If period Is Nothing Then Return Nothing
         Return RequestFromPeriod(period)
     End Function
@@ -149,13 +149,13 @@ Partial Public NotInheritable Class SilaFinancialStatementsService
                                                   ByVal connectionString As String) As Boolean
         If periodID = 0 Then Return False
         Try
-            Dim period As DataRow = SilaFinancialStatementsSchemaService.GetPeriod(periodID, connectionString)
+            Dim period As DataRow = VelratoFinancialStatementsSchemaService.GetPeriod(periodID, connectionString)
             If period Is Nothing Then Return False
 
             Dim comparativeID As Long = SafeLong(period("ComparativePeriodID"))
             If comparativeID = 0 Then Return False
 
-            Dim comparative As DataRow = SilaFinancialStatementsSchemaService.GetPeriod(comparativeID, connectionString)
+            Dim comparative As DataRow = VelratoFinancialStatementsSchemaService.GetPeriod(comparativeID, connectionString)
             If comparative Is Nothing OrElse Not SafeBoolean(comparative("IsImported")) Then
                 Return False
             End If
@@ -175,7 +175,7 @@ Partial Public NotInheritable Class SilaFinancialStatementsService
 #Region " Package Actions "
 
     Public Shared Function Prepare(ByVal periodID As Long) As SilaFinancialOperationResult
-        If Not SilaFinancialStatementsSchemaService.HasPermission("AllowPrepareFinancialStatements", Nothing) Then
+        If Not VelratoFinancialStatementsSchemaService.HasPermission("AllowPrepareFinancialStatements", Nothing) Then
             Return SilaFinancialOperationResult.Fail("لا توجد صلاحية إعداد القوائم المالية.")
         End If
 
@@ -192,7 +192,7 @@ Partial Public NotInheritable Class SilaFinancialStatementsService
     End Function
 
     Public Shared Function Approve(ByVal issueID As Long, ByVal accountingOverrideReason As String) As SilaFinancialOperationResult
-        If Not SilaFinancialStatementsSchemaService.HasPermission("AllowApproveFinancialStatements", Nothing) Then
+        If Not VelratoFinancialStatementsSchemaService.HasPermission("AllowApproveFinancialStatements", Nothing) Then
             Return SilaFinancialOperationResult.Fail("لا توجد صلاحية اعتماد القوائم المالية.")
         End If
 
@@ -305,7 +305,7 @@ Partial Public NotInheritable Class SilaFinancialStatementsService
     End Function
 
     Public Shared Function LoadIssues(ByVal periodID As Long) As DataTable
-        Dim schemaError As String = SilaFinancialStatementsSchemaService.EnsureSchema(Nothing)
+        Dim schemaError As String = VelratoFinancialStatementsSchemaService.EnsureSchema(Nothing)
         If schemaError <> "" Then Throw New Exception(schemaError)
         Return ExecuteTable(CurrentConnectionString(), "SELECT IssueID,PeriodID,VersionNo,StatusCode,CASE WHEN StatusCode=1 AND ISNULL(HasAccountingExceptions,0)=1 THEN N'معد مع ملاحظات' WHEN StatusCode=2 AND ISNULL(ExceptionApproved,0)=1 THEN N'معتمد بتجاوز محاسبي' WHEN StatusCode=1 THEN N'معد' WHEN StatusCode=2 THEN N'معتمد' WHEN StatusCode=3 THEN N'مستبدل' WHEN StatusCode=4 THEN N'مستورد' ELSE N'' END StatusName,PreparedUser,PreparedDate,ApprovedUser,ApprovedDate,LedgerFingerprint,SourceDatabaseName,HasAccountingExceptions,ExceptionApproved,ExceptionReason,ExceptionUser,ExceptionDate FROM dbo.TblFinancialStatementIssue WHERE PeriodID=@PeriodID ORDER BY VersionNo DESC", New SqlParameter("@PeriodID", SqlDbType.BigInt) With {.Value = periodID})
     End Function
@@ -315,7 +315,7 @@ Partial Public NotInheritable Class SilaFinancialStatementsService
     End Function
 
     Public Shared Function FindAnnualPeriod(ByVal fromDate As Date, ByVal toDate As Date) As Long
-        Dim schemaError As String = SilaFinancialStatementsSchemaService.EnsureSchema(Nothing)
+        Dim schemaError As String = VelratoFinancialStatementsSchemaService.EnsureSchema(Nothing)
         If schemaError <> "" Then Return 0
         Return SafeLong(ExecuteScalar(CurrentConnectionString(),
             "SELECT TOP(1) PeriodID FROM dbo.TblFinancialStatementPeriod WHERE Del<>1 AND PeriodKind=@PeriodKind AND FromDate=@FromDate AND ToDate=@ToDate ORDER BY PeriodID DESC",
@@ -325,7 +325,7 @@ Partial Public NotInheritable Class SilaFinancialStatementsService
     End Function
 
     Public Shared Function ValidateTarheelReady(ByVal periodID As Long) As SilaFinancialOperationResult
-        Dim period As DataRow = SilaFinancialStatementsSchemaService.GetPeriod(periodID, Nothing)
+        Dim period As DataRow = VelratoFinancialStatementsSchemaService.GetPeriod(periodID, Nothing)
         If period Is Nothing Then Return SilaFinancialOperationResult.Fail("حدد فترة مالية سنوية للترحيل.")
         If SafeInteger(period("PeriodKind")) <> SilaFinancialStatementPeriodKind.Annual Then Return SilaFinancialOperationResult.Fail("الترحيل يتطلب فترة مالية سنوية.")
 

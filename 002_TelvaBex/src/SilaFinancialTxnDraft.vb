@@ -45,7 +45,7 @@ Public NotInheritable Class SilaFinancialTxnDraft
         Get
             ' Totals are recomputed on every read from the current lines and header, so read once
             ' when several values are needed.
-            Return SilaFinancialTxnService.ComputeTotals(Me)
+            Return VelratoFinancialTxnService.ComputeTotals(Me)
         End Get
     End Property
 End Class

@@ -17,7 +17,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
 
         ' Checked after analysis and before any run row is created. A denied user leaves no run
         ' record behind.
-        If Not SilaFinancialStatementsSchemaService.HasPermission("AllowFiscalYearZeroOnly", Nothing) Then
+        If Not VelratoFinancialStatementsSchemaService.HasPermission("AllowFiscalYearZeroOnly", Nothing) Then
             Return VelratoFiscalYearClosingResult.Fail("لا تملك صلاحية تصفير الحركة وفتح سنة جديدة داخل قاعدة التشغيل.", 0)
         End If
 
@@ -161,7 +161,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
             Return VelratoFiscalYearClosingResult.Fail(BranchDatabaseLine, runId)
         End If
 
-        Dim connectionString = SilaFinancialStatementsSchemaService.ResolveConnectionString(Nothing)
+        Dim connectionString = VelratoFinancialStatementsSchemaService.ResolveConnectionString(Nothing)
         Try
             Dim run = LoadRun(connectionString, runId)
             If run Is Nothing Then Return VelratoFiscalYearClosingResult.Fail("عملية الترحيل غير موجودة.", runId)
@@ -194,20 +194,20 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
 
             Dim mode = CType(Convert.ToInt32(run("ModeCode")), SilaFiscalYearClosingMode)
             If mode = SilaFiscalYearClosingMode.SeparateDatabase Then
-                If Not SilaFinancialStatementsSchemaService.HasPermission("AllowFiscalYearRollover", Nothing) Then
+                If Not VelratoFinancialStatementsSchemaService.HasPermission("AllowFiscalYearRollover", Nothing) Then
                     Return VelratoFiscalYearClosingResult.Fail("لا تملك صلاحية استكمال ترحيل سنة بقاعدة مستقلة.", runId)
                 End If
                 Return ResumeSeparateDatabaseRun(connectionString, run)
             End If
 
             If mode = SilaFiscalYearClosingMode.ZeroOnly Then
-                If Not SilaFinancialStatementsSchemaService.HasPermission("AllowFiscalYearZeroOnly", Nothing) Then
+                If Not VelratoFinancialStatementsSchemaService.HasPermission("AllowFiscalYearZeroOnly", Nothing) Then
                     Return VelratoFiscalYearClosingResult.Fail("لا تملك صلاحية استكمال تصفير الحركة وفتح سنة جديدة.", runId)
                 End If
                 Return ResumeZeroOnlyRun(connectionString, run)
             End If
 
-            If Not SilaFinancialStatementsSchemaService.HasPermission("AllowSameDatabaseClose", Nothing) Then
+            If Not VelratoFinancialStatementsSchemaService.HasPermission("AllowSameDatabaseClose", Nothing) Then
                 Return VelratoFiscalYearClosingResult.Fail("لا تملك صلاحية استكمال إقفال سنة داخل نفس القاعدة.", runId)
             End If
             Return ResumeSameDatabaseRun(connectionString, run)

@@ -14,13 +14,13 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
             Return VelratoFiscalYearClosingResult.Fail(BranchDatabaseLine, 0L)
         End If
 
-        If Not SilaFinancialStatementsSchemaService.HasPermission("AllowReopenFiscalYear", Nothing) Then
+        If Not VelratoFinancialStatementsSchemaService.HasPermission("AllowReopenFiscalYear", Nothing) Then
             Return VelratoFiscalYearClosingResult.Fail("لا تملك صلاحية إعادة فتح سنة مؤرشفة.", 0L)
         End If
 
         If String.IsNullOrWhiteSpace(reason) Then Return VelratoFiscalYearClosingResult.Fail("سبب إعادة فتح السنة إلزامي.", 0L)
 
-        Dim companyConnection = SilaFinancialStatementsSchemaService.ResolveConnectionString(Nothing)
+        Dim companyConnection = VelratoFinancialStatementsSchemaService.ResolveConnectionString(Nothing)
         Dim archive = NormalizeDatabaseName(databaseName)
         Dim archiveConnection = BuildDatabaseConnectionString(companyConnection, archive, False)
         Dim reopenedUpdatability = False
@@ -84,12 +84,12 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
             Return result
         End If
 
-        If Not SilaFinancialStatementsSchemaService.HasPermission("AllowReopenFiscalYear", Nothing) Then
+        If Not VelratoFinancialStatementsSchemaService.HasPermission("AllowReopenFiscalYear", Nothing) Then
             result.Message = "لا تملك صلاحية تجهيز فروق سنة مؤرشفة معاد فتحها."
             Return result
         End If
 
-        Dim companyConnection = SilaFinancialStatementsSchemaService.ResolveConnectionString(Nothing)
+        Dim companyConnection = VelratoFinancialStatementsSchemaService.ResolveConnectionString(Nothing)
         Try
             Dim run = LoadRun(companyConnection, runId)
             If run Is Nothing Then Throw New Exception("عملية الترحيل غير موجودة.")
@@ -190,12 +190,12 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
             Return result
         End If
 
-        If Not SilaFinancialStatementsSchemaService.HasPermission("AllowPostPriorYearAdjustment", Nothing) Then
+        If Not VelratoFinancialStatementsSchemaService.HasPermission("AllowPostPriorYearAdjustment", Nothing) Then
             result.Message = "لا تملك صلاحية اعتماد قيد تصحيح سنة سابقة."
             Return result
         End If
 
-        Dim companyConnection = SilaFinancialStatementsSchemaService.ResolveConnectionString(Nothing)
+        Dim companyConnection = VelratoFinancialStatementsSchemaService.ResolveConnectionString(Nothing)
         Try
             Using connection As New SqlConnection(companyConnection)
                 connection.Open()
@@ -239,7 +239,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
     ''' Lists rollover runs newest first. With no argument it uses the resolved company connection.
     ''' </summary>
     Public Shared Function LoadRuns(Optional connectionString As String = Nothing) As DataTable
-        Return ExecuteTableValue(SilaFinancialStatementsSchemaService.ResolveConnectionString(connectionString), "SELECT RolloverID,PeriodID,ModeCode,StatusCode,ArchiveDatabaseName,PeriodFromDate,PeriodToDate,NewPeriodFromDate,NewPeriodToDate,ClosingQaidID,OpeningQaidID,HasAccountingOverride,OverrideReason,OverrideUser,OverrideDate,LastError,CreatedDate,CompletedDate FROM dbo.TblFiscalYearRollover ORDER BY RolloverID DESC")
+        Return ExecuteTableValue(VelratoFinancialStatementsSchemaService.ResolveConnectionString(connectionString), "SELECT RolloverID,PeriodID,ModeCode,StatusCode,ArchiveDatabaseName,PeriodFromDate,PeriodToDate,NewPeriodFromDate,NewPeriodToDate,ClosingQaidID,OpeningQaidID,HasAccountingOverride,OverrideReason,OverrideUser,OverrideDate,LastError,CreatedDate,CompletedDate FROM dbo.TblFiscalYearRollover ORDER BY RolloverID DESC")
     End Function
 #End Region
 

@@ -153,7 +153,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
         Dim openingLineCount As Integer
         Dim emptyBookCount As Integer
         Try
-            masterConnectionString = If(String.IsNullOrWhiteSpace(connectionString), SilaFinancialStatementsSchemaService.ResolveConnectionString(Nothing), connectionString)
+            masterConnectionString = If(String.IsNullOrWhiteSpace(connectionString), VelratoFinancialStatementsSchemaService.ResolveConnectionString(Nothing), connectionString)
             Using connection As New SqlClient.SqlConnection(masterConnectionString)
                 connection.Open()
                 ' If the rollover table is missing, an empty result is returned, which gives the

@@ -66,7 +66,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
     ''' </summary>
     Public Shared Function EnsureSchema(Optional ByVal connectionString As String = Nothing) As String
         Try
-            Dim cs = SilaFinancialStatementsSchemaService.ResolveConnectionString(connectionString)
+            Dim cs = VelratoFinancialStatementsSchemaService.ResolveConnectionString(connectionString)
             Dim securityChanged As Boolean
             Using cn As New SqlConnection(cs)
                 cn.Open()
@@ -77,7 +77,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
                 securityChanged = EnsureSecurityColumns(cn)
             End Using
             If securityChanged AndAlso String.IsNullOrWhiteSpace(connectionString) Then
-                SilaFinancialStatementsSchemaService.RefreshCurrentUserSecurity(cs)
+                VelratoFinancialStatementsSchemaService.RefreshCurrentUserSecurity(cs)
             End If
             EnsureCompanyRegistry()
             Return ""
@@ -134,11 +134,11 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
         ' ZeroOnly are permission-checked here, and other modes pass through.
         If SilaBranchMode.IsBranchDatabase Then Throw New InvalidOperationException(BranchDatabaseLine)
         If request.Mode = SilaFiscalYearClosingMode.SeparateDatabase _
-           AndAlso Not SilaFinancialStatementsSchemaService.HasPermission("AllowFiscalYearRollover", Nothing) Then
+           AndAlso Not VelratoFinancialStatementsSchemaService.HasPermission("AllowFiscalYearRollover", Nothing) Then
             Throw New UnauthorizedAccessException("لا تملك صلاحية ترحيل السنة.")
         End If
         If request.Mode = SilaFiscalYearClosingMode.ZeroOnly _
-           AndAlso Not SilaFinancialStatementsSchemaService.HasPermission("AllowFiscalYearZeroOnly", Nothing) Then
+           AndAlso Not VelratoFinancialStatementsSchemaService.HasPermission("AllowFiscalYearZeroOnly", Nothing) Then
             Throw New UnauthorizedAccessException("لا تملك صلاحية تصفير السنة.")
         End If
 
@@ -214,7 +214,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
             gated.Message = gateMessage
             Return gated
         End If
-        If Not SilaFinancialStatementsSchemaService.HasPermission("AllowSameDatabaseClose", Nothing) Then
+        If Not VelratoFinancialStatementsSchemaService.HasPermission("AllowSameDatabaseClose", Nothing) Then
             Return VelratoFiscalYearClosingResult.Fail("لا تملك صلاحية إقفال سنة داخل نفس قاعدة البيانات.", 0)
         End If
 
@@ -276,7 +276,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
             gated.Message = gateMessage
             Return gated
         End If
-        If Not SilaFinancialStatementsSchemaService.HasPermission("AllowFiscalYearRollover", Nothing) Then
+        If Not VelratoFinancialStatementsSchemaService.HasPermission("AllowFiscalYearRollover", Nothing) Then
             Return VelratoFiscalYearClosingResult.Fail(
                 "لا تملك صلاحية ترحيل سنة وفتحها بقاعدة مستقلة.", 0)
         End If

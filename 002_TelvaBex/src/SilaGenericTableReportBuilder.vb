@@ -870,7 +870,7 @@ Public NotInheritable Class SilaGenericTableReportBuilder
     End Function
 
     Private Shared Function NormalizeCaption(value As String) As String
-        Return SilaCanonicalTerms.NormalizeArabic(SilaResultFormatter.NormalizeOutgoingText(value)).ToLowerInvariant().Replace(" ", "").Replace("ـ", "").Replace("_", "")
+        Return VelratoCanonicalTerms.NormalizeArabic(SilaResultFormatter.NormalizeOutgoingText(value)).ToLowerInvariant().Replace(" ", "").Replace("ـ", "").Replace("_", "")
     End Function
 
     Private Shared Sub LogFinalColumnSet(plan As SilaQueryPlan, report As SilaGenericTableReport, logContext As SilaAiLogContext)
@@ -918,7 +918,7 @@ Public NotInheritable Class SilaGenericTableReportBuilder
     End Function
 
     Private Shared Function ResolveWidth(columnName As String) As Integer
-        Dim key As String = SilaCanonicalTerms.NormalizeArabic(If(columnName, "")).ToLowerInvariant()
+        Dim key As String = VelratoCanonicalTerms.NormalizeArabic(If(columnName, "")).ToLowerInvariant()
 
         If key = "ت.ت" Then
             Return 55

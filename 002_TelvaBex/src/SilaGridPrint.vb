@@ -403,7 +403,7 @@ Friend NotInheritable Class SilaGridPrint
         If PreparedLinks.TryGetValue(link, state) Then Return
         state = New LinkState()
         PreparedLinks.Add(link, state)
-        SilaReportFrame.ApplyNeutralLook(link)
+        VelratoReportFrame.ApplyNeutralLook(link)
         AddHandler link.BeforeCreateAreas, Sub(sender As Object, e As EventArgs)
                                                Dim grid = TryCast(link.Component, GridControl)
                                                If grid IsNot Nothing Then SilaDocumentStateMark.ApplyToPrintingSystem(link.PrintingSystem, grid.FindForm())
@@ -503,7 +503,7 @@ Friend NotInheritable Class SilaGridPrint
         ps.PageSettings.Landscape = True
         link.RightToLeftLayout = True
         PrepareRightToLeft(link)
-        SilaReportFrame.Apply(link, info)
+        VelratoReportFrame.Apply(link, info)
         ps.ExportOptions.PrintPreview.DefaultFileName = info.Title
         Return link
     End Function
@@ -521,7 +521,7 @@ Friend NotInheritable Class SilaGridPrint
         ' Set after PrepareRightToLeft but read at build time, so a right-to-left grid is sized
         ' here and not reordered.
         link.RightToLeftLayout = (grid.RightToLeft = RightToLeft.Yes)
-        SilaReportFrame.Apply(link, info)
+        VelratoReportFrame.Apply(link, info)
         ' The tatweel character is removed from the file name, and a fixed name is used when the
         ' title is blank.
         ps.ExportOptions.PrintPreview.DefaultFileName = If(String.IsNullOrWhiteSpace(info.Title), "تقرير", info.Title.Replace("ـ", "").Trim())

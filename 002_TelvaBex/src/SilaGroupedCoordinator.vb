@@ -158,7 +158,7 @@ Public NotInheritable Class SilaGroupedCoordinator
                             If candidate.ServerUtc > selected.ServerUtc OrElse
                                (candidate.ServerUtc = selected.ServerUtc AndAlso candidate.Generation >= selected.Generation) Then selected = candidate
                         Next
-                        SilaActivationLog.Note("Grouped", "SelectSavedContext", "LATEST_COMPANY_BINDING", "count=" & marks.Count.ToString())
+                        VelratoActivationLog.Note("Grouped", "SelectSavedContext", "LATEST_COMPANY_BINDING", "count=" & marks.Count.ToString())
                     End If
 
                     ' SelectContext takes the gate again on the same thread, which Monitor allows.
@@ -170,10 +170,10 @@ Public NotInheritable Class SilaGroupedCoordinator
                 _current = Nothing
                 _lastResult = Nothing
                 _associationConfirmed = False
-                SilaActivationLog.Note("Grouped", "SelectSavedContext", "StateUnavailable",
+                VelratoActivationLog.Note("Grouped", "SelectSavedContext", "StateUnavailable",
                     "error=" & ex.GetType().Name &
                     " hashNow=" & Path.GetFileName(_store.Paths.ApplicationDirectory) &
-                    " folders=" & SilaGroupedRootResolver.StoredFolderCount(Path.GetDirectoryName(Path.GetDirectoryName(_store.Paths.ApplicationDirectory))).ToString())
+                    " folders=" & VelratoGroupedRootResolver.StoredFolderCount(Path.GetDirectoryName(Path.GetDirectoryName(_store.Paths.ApplicationDirectory))).ToString())
                 Return New VelratoGroupedSavedBindingResult(SilaGroupedSavedBindingStatus.StateUnavailable, Nothing)
             End Try
         End SyncLock
@@ -309,7 +309,7 @@ Public NotInheritable Class SilaGroupedCoordinator
             ' belonging to the context that replaced theirs.
             If Not IsCurrent(context) Then Return Failure("STALE_CONTEXT")
             If response Is Nothing OrElse response.Request Is Nothing OrElse response.Request.Epoch <> context.Epoch OrElse
-               Not SilaGroupedPolicy.IsCurrentResponse(response, context.CreateRequest(response.Request.Operation, response.Request.ResourceKind, response.Request.ResourceKey, response.Request.ExpectedResourceSeatId)) OrElse
+               Not VelratoGroupedPolicy.IsCurrentResponse(response, context.CreateRequest(response.Request.Operation, response.Request.ResourceKind, response.Request.ResourceKey, response.Request.ExpectedResourceSeatId)) OrElse
                 (_current.AgreementId > 0 AndAlso response.AgreementId > 0 AndAlso
                  (response.AgreementId <> _current.AgreementId OrElse response.DeviceSeatId <> _current.DeviceSeatId)) Then _
                 Return Publish(Failure("INVALID_CONTEXT_RESPONSE"))
@@ -342,7 +342,7 @@ Public NotInheritable Class SilaGroupedCoordinator
                 End If
                 ' Validate may return a different response object, and everything below uses that
                 ' returned value.
-                response = SilaGroupedPersistence.Validate(response)
+                response = VelratoGroupedPersistence.Validate(response)
                 'No grouped snapshot or later reissue is possible before the
                 'local installation can be associated with SaaS identity; a
                 'successful unknown org must therefore remain seat discovery.
@@ -399,7 +399,7 @@ Public NotInheritable Class SilaGroupedCoordinator
                             'moderately ahead of the monotonic trust interval, while the derived UTC
                             'still advanced, must heal immediately rather than per failed retry.
                             If hasServerMark AndAlso mark.ObservedUtc - trusted > FutureMarkRepairTolerance AndAlso trusted > mark.ServerUtc AndAlso Math.Abs((UtcNow() - trusted).TotalMinutes) <= FutureMarkRepairTolerance.TotalMinutes Then
-                                SilaActivationLog.Note("Grouped", "Commit", "CLOCK_HIGHWATER_REPAIRED", "aheadMin=" & CLng((mark.ObservedUtc - trusted).TotalMinutes).ToString(Globalization.CultureInfo.InvariantCulture))
+                                VelratoActivationLog.Note("Grouped", "Commit", "CLOCK_HIGHWATER_REPAIRED", "aheadMin=" & CLng((mark.ObservedUtc - trusted).TotalMinutes).ToString(Globalization.CultureInfo.InvariantCulture))
                             Else
                                 ' Otherwise the trusted time never falls below the stored
                                 ' high-water mark. A local reading is mixed in only when this
@@ -411,7 +411,7 @@ Public NotInheritable Class SilaGroupedCoordinator
                                     If localNow > trusted Then trusted = localNow
                                 End If
                             End If
-                            If Not SilaGroupedPolicy.IsDeviceLeaseUsable(response, request, trusted, index.Denials) Then Return Publish(Failure("AUTHORITY_OR_LEASE_DENIED"))
+                            If Not VelratoGroupedPolicy.IsDeviceLeaseUsable(response, request, trusted, index.Denials) Then Return Publish(Failure("AUTHORITY_OR_LEASE_DENIED"))
                             ' An unconfirmed association is promoted but recorded as False. It
                             ' becomes True only once the callback has run and the index proved
                             ' unchanged.
@@ -440,7 +440,7 @@ Public NotInheritable Class SilaGroupedCoordinator
                             'The persisted index is now authoritative. Publish the selector
                             'before optional historical root cleanup so its retry cannot
                             'manufacture a false activation denial after a valid grant.
-                            SilaGroupedRootResolver.SaveCurrent(_current.Paths)
+                            VelratoGroupedRootResolver.SaveCurrent(_current.Paths)
                             _current = Promote(_current, response)
                             ' The server anchor is the trusted time plus the current monotonic
                             ' reading. Later NowFor calls measure elapsed time from this pair.
@@ -465,7 +465,7 @@ Public NotInheritable Class SilaGroupedCoordinator
                             Return Publish(Failure("DEVICE_CLOCK_OR_ATTEMPT_DENIED"))
                         End If
                         Dim stored = snapshotState.Resources.Find(Function(x) x.Request.ResourceKind = request.ResourceKind AndAlso x.Request.ResourceKey = request.ResourceKey)
-                        If Not SilaGroupedPolicy.CanUseAfterResourceAttempt(stored, response, snapshotState.Device, request, effectiveNow, index.Denials) Then Return Publish(Failure("RESOURCE_DENIED"))
+                        If Not VelratoGroupedPolicy.CanUseAfterResourceAttempt(stored, response, snapshotState.Device, request, effectiveNow, index.Denials) Then Return Publish(Failure("RESOURCE_DENIED"))
                         If stored IsNot Nothing Then snapshotState.Resources.Remove(stored)
                         ' Any stored entry for the same kind and key is replaced, so each resource
                         ' keeps at most one lease in the snapshot.
@@ -517,7 +517,7 @@ Public NotInheritable Class SilaGroupedCoordinator
                 If Not MatchesRequest(_current, request) Then Return Publish(Failure("INVALID_CONTEXT_REQUEST"))
                 Return Publish(EvaluateCore(_current, request))
             Catch ex As Exception
-                SilaActivationLog.Note("Grouped", "EvaluateException", ex.GetType().Name, Nothing)
+                VelratoActivationLog.Note("Grouped", "EvaluateException", ex.GetType().Name, Nothing)
                 Return Publish(Failure("STATE_UNAVAILABLE"))
             End Try
         End SyncLock
@@ -586,10 +586,10 @@ Public NotInheritable Class SilaGroupedCoordinator
                 If context.DeviceGeneration <> snapshot.DeviceGeneration Then _current = WithObservedReset(_current, _current.ObservedResetId, snapshot.DeviceGeneration) : Return Failure("DEVICE_REVISION_CHANGED")
                 Dim effectiveNow = NowFor(context, mark.ObservedUtc)
                 If effectiveNow < mark.ObservedUtc Then Return Failure("CLOCK_ROLLBACK")
-                Dim usable = SilaGroupedPolicy.IsDeviceLeaseUsable(snapshot.Device, request, effectiveNow, index.Denials), resource As VelratoGroupedResponse = Nothing
+                Dim usable = VelratoGroupedPolicy.IsDeviceLeaseUsable(snapshot.Device, request, effectiveNow, index.Denials), resource As VelratoGroupedResponse = Nothing
                 If request.Operation = SilaGroupedOperation.ResourceLease Then
                     resource = snapshot.Resources.Find(Function(x) x.Request.ResourceKind = request.ResourceKind AndAlso x.Request.ResourceKey = request.ResourceKey)
-                    usable = usable AndAlso SilaGroupedPolicy.IsResourceLeaseUsable(resource, snapshot.Device, request, effectiveNow, index.Denials)
+                    usable = usable AndAlso VelratoGroupedPolicy.IsResourceLeaseUsable(resource, snapshot.Device, request, effectiveNow, index.Denials)
                 End If
                 Return New VelratoGroupedStateResult(If(usable, "ACTIVE", "AUTHORITY_OR_LEASE_DENIED"), usable, snapshot.Device, resource, effectiveNow, False)
             End Function)

@@ -131,7 +131,7 @@ Public NotInheritable Class SilaGroupedProtocol
         Dim warning = NonnegativeInt(row, "OfflineWarningDays")
         Need(block <= 90 AndAlso warning <= block AndAlso start <= serverUtc AndAlso valid > serverUtc AndAlso
              leaseUntil <= valid AndAlso leaseUntil <= serverUtc.AddDays(block), "Invalid device lease bounds.")
-        Dim features As New List(Of SilaGroupedFeature)
+        Dim features As New List(Of VelratoGroupedFeature)
         Dim seen As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         Need(data.Tables(1).Columns.Contains("FeatureCode") AndAlso data.Tables(1).Columns.Contains("LegacyPermissionTitle"), "Missing feature columns.")
         For Each featureRow As DataRow In data.Tables(1).Rows
@@ -139,9 +139,9 @@ Public NotInheritable Class SilaGroupedProtocol
             ' Feature codes are compared case-insensitively, so codes that differ only in case
             ' count as duplicates.
             Need(seen.Add(featureCode), "Duplicate feature.")
-            features.Add(New SilaGroupedFeature(featureCode, NullableText(featureRow, "LegacyPermissionTitle")))
+            features.Add(New VelratoGroupedFeature(featureCode, NullableText(featureRow, "LegacyPermissionTitle")))
         Next
-        Dim terms As New SilaGroupedDeviceTerms(PositiveLong(row, "LicenseId"), start, valid, entitlements, profile, activity,
+        Dim terms As New VelratoGroupedDeviceTerms(PositiveLong(row, "LicenseId"), start, valid, entitlements, profile, activity,
                                                 warning, block, NonnegativeInt(row, "ExpiryWarningDays"), PositiveInt(row, "MaxDevices"),
                                                 Text(row, "EntitlementsPipe", True), NullableText(row, "EffectiveDisplayName"), features,
                                                 If(row.Table.Columns.Contains("BillingStartsAtUtc") AndAlso Not row.IsNull("BillingStartsAtUtc"), Utc(row, "BillingStartsAtUtc"), New Nullable(Of DateTime)()),
@@ -157,12 +157,12 @@ Public NotInheritable Class SilaGroupedProtocol
             Return New VelratoGroupedResponse(request, SilaGroupedOutcome.Ungrouped, code, SilaGroupedDenialScope.None, 0L, 0L, 0L, Nothing, Nothing, Nothing, Nothing, Nothing)
         End If
         Need(code = "GROUPED" AndAlso data.Tables.Count = 2, "Malformed discovery.")
-        Dim businesses As New List(Of SilaGroupedBusiness)
+        Dim businesses As New List(Of VelratoGroupedBusiness)
         Dim ids As New HashSet(Of Guid)
         For Each row As DataRow In data.Tables(1).Rows
             Dim id = GuidValue(row, "BusinessId")
             Need(ids.Add(id), "Duplicate business.")
-            businesses.Add(New SilaGroupedBusiness(id, Text(row, "BusinessName"), Text(row, "ActivityCode"), PositiveInt(row, "ProfileVersion")))
+            businesses.Add(New VelratoGroupedBusiness(id, Text(row, "BusinessName"), Text(row, "ActivityCode"), PositiveInt(row, "ProfileVersion")))
         Next
         ' An empty business table is an error, not an empty group.
         Need(businesses.Count > 0, "Grouped discovery has no permitted business.")

@@ -87,14 +87,14 @@ Friend NotInheritable Class SilaGroupedStateStore
         WriteInitializationStage(1)
     End Sub
     Private Function ReadInitializationStage() As Integer
-        Return SilaGroupedPersistence.Unprotect(Of Integer)(Paths, "initialization", ReadAllBytesWithTransientRetry(Paths.InitializationPath), Function(r)
+        Return VelratoGroupedPersistence.Unprotect(Of Integer)(Paths, "initialization", ReadAllBytesWithTransientRetry(Paths.InitializationPath), Function(r)
             Dim stage = r.ReadInt32() : If stage <> 1 AndAlso stage <> 2 Then Throw New InvalidDataException("Invalid initialization stage.")
             Return stage
         End Function)
     End Function
     Private Sub WriteInitializationStage(ByVal stage As Integer)
         Dim store As New SilaActivationDurableFileStore(Paths.InitializationPath, Nothing)
-        store.SaveAndVerify(SilaGroupedPersistence.Protect(Paths, "initialization", Sub(w) w.Write(stage)))
+        store.SaveAndVerify(VelratoGroupedPersistence.Protect(Paths, "initialization", Sub(w) w.Write(stage)))
     End Sub
     Friend Sub SaveIndex(ByVal index As VelratoGroupedAuthorityIndex)
         ' Only bootstrap and recovery write the index through SaveIndexCore before stage 2.
@@ -105,7 +105,7 @@ Friend NotInheritable Class SilaGroupedStateStore
         ' The caller's index object has its generation raised even if the write that follows
         ' fails.
         index.Generation = checkedIncrement(index.Generation)
-        Dim bytes = SilaGroupedPersistence.Protect(Paths, "authority", Sub(w) WriteIndex(w, index))
+        Dim bytes = VelratoGroupedPersistence.Protect(Paths, "authority", Sub(w) WriteIndex(w, index))
         ' Decoding the protected bytes before writing ensures nothing reaches disk that
         ' DecodeIndex would refuse on the next load, such as a duplicate scope or a reset lacking
         ' a fresh watermark.
@@ -124,22 +124,22 @@ Friend NotInheritable Class SilaGroupedStateStore
     ''' with Guid.Parse.
     ''' </summary>
     Private Sub WriteIndex(ByVal w As BinaryWriter, ByVal index As VelratoGroupedAuthorityIndex)
-        w.Write(index.Generation) : w.Write(index.Denials.Count) : For Each item In index.Denials : SilaGroupedPersistence.WriteResponse(w, item) : Next
+        w.Write(index.Generation) : w.Write(index.Denials.Count) : For Each item In index.Denials : VelratoGroupedPersistence.WriteResponse(w, item) : Next
         w.Write(index.Scopes.Count)
-        For Each scope In index.Scopes : w.Write(scope.Business.ToString("D")) : w.Write(scope.Code) : w.Write(scope.Agreement) : w.Write(scope.Seat) : w.Write(scope.Generation) : w.Write(scope.DeviceGeneration) : w.Write(scope.RecoveredResetId.ToString("D")) : w.Write(scope.Digest) : SilaGroupedPersistence.WriteUtc(w, scope.ObservedUtc) : SilaGroupedPersistence.WriteUtc(w, scope.ServerUtc) : w.Write(scope.AgreementVersion) : w.Write(scope.ProfileVersion) : w.Write(scope.ActivityCode) : Next
+        For Each scope In index.Scopes : w.Write(scope.Business.ToString("D")) : w.Write(scope.Code) : w.Write(scope.Agreement) : w.Write(scope.Seat) : w.Write(scope.Generation) : w.Write(scope.DeviceGeneration) : w.Write(scope.RecoveredResetId.ToString("D")) : w.Write(scope.Digest) : VelratoGroupedPersistence.WriteUtc(w, scope.ObservedUtc) : VelratoGroupedPersistence.WriteUtc(w, scope.ServerUtc) : w.Write(scope.AgreementVersion) : w.Write(scope.ProfileVersion) : w.Write(scope.ActivityCode) : Next
         w.Write(index.Resets.Count)
-        For Each ticket In index.Resets : SilaGroupedPersistence.WriteRequest(w, ticket.Request) : w.Write(ticket.ResetId.ToString("D")) : SilaGroupedPersistence.WriteUtc(w, ticket.BarrierUtc) : w.Write(ticket.IsPending) : Next
+        For Each ticket In index.Resets : VelratoGroupedPersistence.WriteRequest(w, ticket.Request) : w.Write(ticket.ResetId.ToString("D")) : VelratoGroupedPersistence.WriteUtc(w, ticket.BarrierUtc) : w.Write(ticket.IsPending) : Next
     End Sub
     Private Function DecodeIndex(ByVal bytes As Byte()) As VelratoGroupedAuthorityIndex
-        Return SilaGroupedPersistence.Unprotect(Of VelratoGroupedAuthorityIndex)(Paths, "authority", bytes, Function(r)
+        Return VelratoGroupedPersistence.Unprotect(Of VelratoGroupedAuthorityIndex)(Paths, "authority", bytes, Function(r)
             Dim index As New VelratoGroupedAuthorityIndex() With {.Generation = r.ReadInt64()}
             If index.Generation <= 0 Then Throw New InvalidDataException("Invalid index generation.")
-            For i = 1 To SilaGroupedPersistence.Count(r)
-                Dim item = SilaGroupedPersistence.ReadResponse(r) : ValidateRequest(item.Request) : If item.Outcome <> SilaGroupedOutcome.Denied Then Throw New InvalidDataException("Invalid authority entry.")
+            For i = 1 To VelratoGroupedPersistence.Count(r)
+                Dim item = VelratoGroupedPersistence.ReadResponse(r) : ValidateRequest(item.Request) : If item.Outcome <> SilaGroupedOutcome.Denied Then Throw New InvalidDataException("Invalid authority entry.")
                 index.Denials.Add(item)
             Next
-            For i = 1 To SilaGroupedPersistence.Count(r)
-                Dim value = New VelratoGroupedWatermark() With {.Business = Guid.Parse(r.ReadString()), .Code = r.ReadString(), .Agreement = r.ReadInt64(), .Seat = r.ReadInt64(), .Generation = r.ReadInt64(), .DeviceGeneration = r.ReadInt64(), .RecoveredResetId = Guid.Parse(r.ReadString()), .Digest = r.ReadString(), .ObservedUtc = SilaGroupedPersistence.ReadUtc(r), .ServerUtc = SilaGroupedPersistence.ReadUtc(r), .AgreementVersion = r.ReadInt32(), .ProfileVersion = r.ReadInt32(), .ActivityCode = r.ReadString()}
+            For i = 1 To VelratoGroupedPersistence.Count(r)
+                Dim value = New VelratoGroupedWatermark() With {.Business = Guid.Parse(r.ReadString()), .Code = r.ReadString(), .Agreement = r.ReadInt64(), .Seat = r.ReadInt64(), .Generation = r.ReadInt64(), .DeviceGeneration = r.ReadInt64(), .RecoveredResetId = Guid.Parse(r.ReadString()), .Digest = r.ReadString(), .ObservedUtc = VelratoGroupedPersistence.ReadUtc(r), .ServerUtc = VelratoGroupedPersistence.ReadUtc(r), .AgreementVersion = r.ReadInt32(), .ProfileVersion = r.ReadInt32(), .ActivityCode = r.ReadString()}
                 ' A scope is rejected if its code changes when rebuilt through a request, or its
                 ' device generation is above its generation. It is also rejected if its digest is
                 ' not 64 uppercase hex digits, its server time is after its observed time or not
@@ -147,8 +147,8 @@ Friend NotInheritable Class SilaGroupedStateStore
                 If New VelratoGroupedRequest(SilaGroupedOperation.DeviceLease, Paths.AppCode, value.Code, Paths.DeviceFingerprint, value.Business, 1, value.Agreement, value.Seat, Nothing, Nothing, 0, Guid.Empty, Nothing).ActivationCode <> value.Code OrElse value.Generation <= 0 OrElse value.DeviceGeneration <= 0 OrElse value.DeviceGeneration > value.Generation OrElse Not IsDigest(value.Digest) OrElse value.ObservedUtc < value.ServerUtc OrElse value.ServerUtc.Ticks Mod TimeSpan.TicksPerSecond <> 0 OrElse value.AgreementVersion <= 0 OrElse value.ProfileVersion <= 0 OrElse String.IsNullOrWhiteSpace(value.ActivityCode) OrElse index.Find(value.Business, value.Code) IsNot Nothing Then Throw New InvalidDataException("Invalid scope high-water.")
                 index.Scopes.Add(value)
             Next
-            For i = 1 To SilaGroupedPersistence.Count(r)
-                Dim request = SilaGroupedPersistence.ReadRequest(r), resetId = Guid.Parse(r.ReadString()), barrier = SilaGroupedPersistence.ReadUtc(r), pending = r.ReadBoolean() : ValidateRequest(request)
+            For i = 1 To VelratoGroupedPersistence.Count(r)
+                Dim request = VelratoGroupedPersistence.ReadRequest(r), resetId = Guid.Parse(r.ReadString()), barrier = VelratoGroupedPersistence.ReadUtc(r), pending = r.ReadBoolean() : ValidateRequest(request)
                 Dim active = index.Find(request.BusinessId, request.ActivationCode)
                 ' Each reset must be a StopDevice request and the only one for its agreement and
                 ' seat. It must also match the current scope for its business and code, so resets
@@ -195,15 +195,15 @@ Friend NotInheritable Class SilaGroupedStateStore
         Return Digest(bytes) = mark.Digest AndAlso state.Generation = mark.Generation AndAlso state.DeviceGeneration = mark.DeviceGeneration AndAlso state.RecoveredResetId = mark.RecoveredResetId AndAlso state.ObservedUtc <= mark.ObservedUtc AndAlso state.Device.AgreementId = mark.Agreement AndAlso state.Device.DeviceSeatId = mark.Seat AndAlso state.Device.ServerUtc.Value = mark.ServerUtc AndAlso state.Device.DeviceTerms.AgreementVersion = mark.AgreementVersion AndAlso state.Device.DeviceTerms.ProfileVersion = mark.ProfileVersion AndAlso state.Device.DeviceTerms.ActivityCode = mark.ActivityCode
     End Function
     Private Function DecodeSnapshot(ByVal bytes As Byte(), ByVal context As VelratoGroupedContext) As VelratoGroupedSnapshot
-        Return SilaGroupedPersistence.Unprotect(Of VelratoGroupedSnapshot)(Paths, "scope", bytes, Function(r)
-            Dim value = New VelratoGroupedSnapshot() With {.Generation = r.ReadInt64(), .DeviceGeneration = r.ReadInt64(), .RecoveredResetId = Guid.Parse(r.ReadString()), .ObservedUtc = SilaGroupedPersistence.ReadUtc(r), .Device = SilaGroupedPersistence.ReadResponse(r)} : ValidateRequest(value.Device.Request)
+        Return VelratoGroupedPersistence.Unprotect(Of VelratoGroupedSnapshot)(Paths, "scope", bytes, Function(r)
+            Dim value = New VelratoGroupedSnapshot() With {.Generation = r.ReadInt64(), .DeviceGeneration = r.ReadInt64(), .RecoveredResetId = Guid.Parse(r.ReadString()), .ObservedUtc = VelratoGroupedPersistence.ReadUtc(r), .Device = VelratoGroupedPersistence.ReadResponse(r)} : ValidateRequest(value.Device.Request)
             With value.Device
                 ' Agreement and seat are checked only when the context already has an agreement id
                 ' above zero.
                 If value.Generation <= 0 OrElse value.DeviceGeneration <= 0 OrElse value.DeviceGeneration > value.Generation OrElse .Outcome <> SilaGroupedOutcome.DeviceLease OrElse .Request.BusinessId <> context.BusinessId OrElse .Request.ActivationCode <> context.ActivationCode OrElse value.ObservedUtc < .ServerUtc.Value OrElse (context.AgreementId > 0 AndAlso (.AgreementId <> context.AgreementId OrElse .DeviceSeatId <> context.DeviceSeatId)) Then Throw New InvalidDataException("Scoped snapshot identity mismatch.")
                 Dim keys As New HashSet(Of String)(StringComparer.Ordinal)
-                For i = 1 To SilaGroupedPersistence.Count(r)
-                    Dim resource = SilaGroupedPersistence.ReadResponse(r) : ValidateRequest(resource.Request)
+                For i = 1 To VelratoGroupedPersistence.Count(r)
+                    Dim resource = VelratoGroupedPersistence.ReadResponse(r) : ValidateRequest(resource.Request)
                     ' Resources must share the device's agreement and seat. Each kind and key pair
                     ' may appear once under ordinal comparison, with a server time no later than
                     ' the snapshot's observed time.
@@ -225,9 +225,9 @@ Friend NotInheritable Class SilaGroupedStateStore
         ' gives 5 and a new scope gives 1. A zero device generation takes the same value.
         state.Generation = checkedIncrement(If(oldScope Is Nothing, 0L, oldScope.Generation))
         If state.DeviceGeneration = 0 Then state.DeviceGeneration = state.Generation
-        Dim bytes = SilaGroupedPersistence.Protect(Paths, "scope", Sub(w)
-                                                                      w.Write(state.Generation) : w.Write(state.DeviceGeneration) : w.Write(state.RecoveredResetId.ToString("D")) : SilaGroupedPersistence.WriteUtc(w, state.ObservedUtc) : SilaGroupedPersistence.WriteResponse(w, state.Device) : w.Write(state.Resources.Count)
-                                                                      For Each item In state.Resources : SilaGroupedPersistence.WriteResponse(w, item) : Next
+        Dim bytes = VelratoGroupedPersistence.Protect(Paths, "scope", Sub(w)
+                                                                      w.Write(state.Generation) : w.Write(state.DeviceGeneration) : w.Write(state.RecoveredResetId.ToString("D")) : VelratoGroupedPersistence.WriteUtc(w, state.ObservedUtc) : VelratoGroupedPersistence.WriteResponse(w, state.Device) : w.Write(state.Resources.Count)
+                                                                      For Each item In state.Resources : VelratoGroupedPersistence.WriteResponse(w, item) : Next
                                                                   End Sub)
         DecodeSnapshot(bytes, context) : Dim store As New SilaActivationDurableFileStore(context.SnapshotPath, Nothing) : store.SaveAndVerify(bytes)
         Dim device = state.Device
@@ -283,9 +283,9 @@ Friend NotInheritable Class SilaGroupedStateStore
     Private Function ReadRetiredCleanup() As List(Of KeyValuePair(Of Guid, String))
         If Not File.Exists(CleanupPath) Then Return New List(Of KeyValuePair(Of Guid, String))()
         Try
-            Return SilaGroupedPersistence.Unprotect(Of List(Of KeyValuePair(Of Guid, String)))(Paths, "retired-scopes", File.ReadAllBytes(CleanupPath), Function(reader) As List(Of KeyValuePair(Of Guid, String))
+            Return VelratoGroupedPersistence.Unprotect(Of List(Of KeyValuePair(Of Guid, String)))(Paths, "retired-scopes", File.ReadAllBytes(CleanupPath), Function(reader) As List(Of KeyValuePair(Of Guid, String))
                                                                                                                                                                Dim result As New List(Of KeyValuePair(Of Guid, String))()
-                                                                                                                                                               For i = 1 To SilaGroupedPersistence.Count(reader)
+                                                                                                                                                               For i = 1 To VelratoGroupedPersistence.Count(reader)
                                                                                                                                                                    Dim business = Guid.Parse(reader.ReadString()), code = reader.ReadString()
                                                                                                                                                                    ' The request is built only to check that the stored
                                                                                                                                                                    ' code survives construction unchanged.
@@ -296,12 +296,12 @@ Friend NotInheritable Class SilaGroupedStateStore
                                                                                                                                                                Return result
                                                                                                                                                            End Function)
         Catch ex As Exception
-            SilaActivationLog.Note("Grouped", "Cleanup", "CLEANUP_QUEUE_UNAVAILABLE", "error=" & ex.GetType().Name)
+            VelratoActivationLog.Note("Grouped", "Cleanup", "CLEANUP_QUEUE_UNAVAILABLE", "error=" & ex.GetType().Name)
             Return New List(Of KeyValuePair(Of Guid, String))()
         End Try
     End Function
     Private Sub SaveRetiredCleanup(ByVal items As List(Of KeyValuePair(Of Guid, String)))
-        Dim bytes = SilaGroupedPersistence.Protect(Paths, "retired-scopes", Sub(writer)
+        Dim bytes = VelratoGroupedPersistence.Protect(Paths, "retired-scopes", Sub(writer)
                                                                                writer.Write(items.Count)
                                                                                For Each item In items : writer.Write(item.Key.ToString("D")) : writer.Write(item.Value) : Next
                                                                            End Sub)
@@ -329,14 +329,14 @@ Friend NotInheritable Class SilaGroupedStateStore
                                               End Function)
                     Catch ex As Exception
                         remaining.Add(item)
-                        SilaActivationLog.Note("Grouped", "Cleanup", "OLD_SCOPE_CLEANUP_PENDING", "error=" & ex.GetType().Name)
+                        VelratoActivationLog.Note("Grouped", "Cleanup", "OLD_SCOPE_CLEANUP_PENDING", "error=" & ex.GetType().Name)
                     End Try
                 End If
             Next
             SaveRetiredCleanup(remaining)
             Return remaining.Count = 0
         Catch ex As Exception
-            SilaActivationLog.Note("Grouped", "Cleanup", "OLD_SCOPE_CLEANUP_PENDING", "error=" & ex.GetType().Name)
+            VelratoActivationLog.Note("Grouped", "Cleanup", "OLD_SCOPE_CLEANUP_PENDING", "error=" & ex.GetType().Name)
             Return False
         End Try
     End Function
@@ -347,7 +347,7 @@ Friend NotInheritable Class SilaGroupedStateStore
     ''' With no scope in reach it is discarded.
     ''' </summary>
     Private Shared Function CanDiscardRecoveredDenial(ByVal index As VelratoGroupedAuthorityIndex, ByVal lease As VelratoGroupedResponse, ByVal denial As VelratoGroupedResponse) As Boolean
-        If Not SilaGroupedPolicy.CanDeviceLeaseRecover(lease, denial) Then
+        If Not VelratoGroupedPolicy.CanDeviceLeaseRecover(lease, denial) Then
             Return False
         End If
 

@@ -63,7 +63,7 @@ Public NotInheritable Class SilaGuideRuntime
         Try
             ' User number 0 counts as administrator. If the lookup fails, the user is treated as
             ' not an administrator.
-            Return SilaWorkspaceAuthorizationService.CurrentUserNumber() = 0
+            Return VelratoWorkspaceAuthorizationService.CurrentUserNumber() = 0
         Catch
             Return False
         End Try
@@ -77,16 +77,16 @@ Public NotInheritable Class SilaGuideRuntime
         If source Is Nothing Then Return Nothing
         Dim nativeTopic As VelratoGuideTopic = Nothing
         ' A topic from the native tour catalog wins over the guide catalog.
-        If SilaGuideTourCatalog.TryResolveNativeTopic(source, nativeTopic) Then
+        If VelratoGuideTourCatalog.TryResolveNativeTopic(source, nativeTopic) Then
             Return nativeTopic
         End If
-        Dim catalog = SilaGuideCatalog.Load(Nothing)
+        Dim catalog = VelratoGuideCatalog.Load(Nothing)
         Dim nativeType = source.GetType()
         ' The most derived type is tried first, and the walk stops at the first type outside this
         ' assembly, so base framework types are never looked up.
         Do While nativeType IsNot Nothing AndAlso Object.ReferenceEquals(
                 nativeType.Assembly, GetType(SilaGuideRuntime).Assembly)
-            Dim found = SilaGuideCatalog.FindForForm(catalog, nativeType.Name,
+            Dim found = VelratoGuideCatalog.FindForForm(catalog, nativeType.Name,
                 source.Name, source.Text)
             If found IsNot Nothing Then Return found
             nativeType = nativeType.BaseType
@@ -97,14 +97,14 @@ Public NotInheritable Class SilaGuideRuntime
     Friend Shared Function IdentityFor(source As Control) As String
         If source Is Nothing OrElse source.IsDisposed Then Return String.Empty
         Dim fallback = String.Empty
-        Dim signature = SilaGuideCatalog.NormalizeArabic(source.Name & " " & source.Text)
-        For Each topic In SilaGuideCatalog.Load(Nothing)
+        Dim signature = VelratoGuideCatalog.NormalizeArabic(source.Name & " " & source.Text)
+        For Each topic In VelratoGuideCatalog.Load(Nothing)
             For Each identity In topic.Forms
                 ' An identity is "Type" or "Type@caption". A caption match returns at once;
                 ' otherwise the first caption-less identity of a matching type is used.
                 Dim pieces = identity.Split("@"c)
                 If Not SilaGuideTourTargets.TypeMatches(source.GetType(), pieces(0)) Then Continue For
-                If pieces.Length > 1 AndAlso signature.Contains(SilaGuideCatalog.NormalizeArabic(pieces(1))) Then
+                If pieces.Length > 1 AndAlso signature.Contains(VelratoGuideCatalog.NormalizeArabic(pieces(1))) Then
                     Return identity
                 End If
                 If pieces.Length = 1 AndAlso fallback = String.Empty Then fallback = identity
@@ -178,7 +178,7 @@ Public NotInheritable Class SilaGuideRuntime
         Dim dlg As New FrmUserGuide()
         dlg.SetSourceContext(source)
         dlg.ShowTopic(topic, notFound)
-        SilaFormPlacement.CenterOnOwner(dlg, owner, False)
+        VelratoFormPlacement.CenterOnOwner(dlg, owner, False)
         If owner Is Nothing Then dlg.Show() Else dlg.Show(owner)
     End Sub
 

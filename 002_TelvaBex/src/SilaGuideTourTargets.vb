@@ -64,7 +64,7 @@ Friend NotInheritable Class SilaGuideTourTargets
             If Not actual.HasValue Then Return "NativeModeUnknown"
             If Not expectedTypes.Contains(actual.Value) Then Return "WrongNativeMode"
         End If
-        If Not String.IsNullOrWhiteSpace(exactCaption) AndAlso Not String.Equals(SilaGuideCatalog.NormalizeArabic(control.Text), SilaGuideCatalog.NormalizeArabic(exactCaption), StringComparison.Ordinal) Then Return "WrongNativeCaption"
+        If Not String.IsNullOrWhiteSpace(exactCaption) AndAlso Not String.Equals(VelratoGuideCatalog.NormalizeArabic(control.Text), VelratoGuideCatalog.NormalizeArabic(exactCaption), StringComparison.Ordinal) Then Return "WrongNativeCaption"
         Return String.Empty
     End Function
 
@@ -100,7 +100,7 @@ Friend NotInheritable Class SilaGuideTourTargets
         Dim expectedCaption As String = If(parts.Length > 1, parts(1), caption)
         ' Caption matching is a substring test over Name and Text joined by a space, so the
         ' caption may match either one. Both sides are normalized first.
-        Dim matches As Func(Of Control, Boolean) = Function(c As Control) Not c Is Nothing AndAlso Not c.IsDisposed AndAlso TypeMatches(c.GetType(), typeName) AndAlso (expectedCaption = String.Empty OrElse SilaGuideCatalog.NormalizeArabic(c.Name & " " & c.Text).Contains(SilaGuideCatalog.NormalizeArabic(expectedCaption)))
+        Dim matches As Func(Of Control, Boolean) = Function(c As Control) Not c Is Nothing AndAlso Not c.IsDisposed AndAlso TypeMatches(c.GetType(), typeName) AndAlso (expectedCaption = String.Empty OrElse VelratoGuideCatalog.NormalizeArabic(c.Name & " " & c.Text).Contains(VelratoGuideCatalog.NormalizeArabic(expectedCaption)))
         Dim node As Control = preferred
         ' The first ancestor of the preferred control whose type matches decides the outcome. A
         ' wrong caption or mode there returns immediately and does not fall back to scanning the

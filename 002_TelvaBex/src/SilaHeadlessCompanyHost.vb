@@ -103,7 +103,7 @@ Friend NotInheritable Class SilaHeadlessCompanyHost
         Try
             ApplyConnection(connection)
         Catch ex As Exception
-            Dim localConfig As VelratoServiceConnectionConfig = SilaBranchLocalCopyService.LocalServiceConfig(_database, connection, _localProfile)
+            Dim localConfig As VelratoServiceConnectionConfig = VelratoBranchLocalCopyService.LocalServiceConfig(_database, connection, _localProfile)
             If localConfig Is Nothing Then
                 Publish("تعذر الاتصال", Describe(ex))
                 Return 2
@@ -137,7 +137,7 @@ Friend NotInheritable Class SilaHeadlessCompanyHost
         Try
             ' The event is named per database so another process can signal a stop. If it cannot
             ' be created, only the other exit conditions remain.
-            _stopEvent = New EventWaitHandle(False, EventResetMode.ManualReset, SilaServicePaths.StopEventName(_database))
+            _stopEvent = New EventWaitHandle(False, EventResetMode.ManualReset, VelratoServicePaths.StopEventName(_database))
         Catch ex As Exception
             Log("STOP_EVENT_UNAVAILABLE " & ex.GetType().Name)
         End Try
@@ -156,7 +156,7 @@ Friend NotInheritable Class SilaHeadlessCompanyHost
             Catch
             End Try
         End If
-        If withOffsite Then OffsiteState.PathOverride = SilaServicePaths.OffsiteStateFile()
+        If withOffsite Then OffsiteState.PathOverride = VelratoServicePaths.OffsiteStateFile()
 
         Using SilaExecutionUserContext.BeginCompanyServiceScope()
             TelvaBexModule.User = "0"
@@ -166,7 +166,7 @@ Friend NotInheritable Class SilaHeadlessCompanyHost
                     StartWhatsAppDispatcher()
                 End If
                 ' The local copy service starts in every mode, including local-copy-only.
-                SilaBranchLocalCopyService.StartForService(_database, _onlineCompanyConnection)
+                VelratoBranchLocalCopyService.StartForService(_database, _onlineCompanyConnection)
             Catch ex As Exception
                 Publish("تعذر تشغيل الخدمات", Describe(ex))
                 Log("START_FAILED " & ex.ToString())
@@ -333,7 +333,7 @@ Friend NotInheritable Class SilaHeadlessCompanyHost
             ' WhatsApp starts only when the company has access to it. The resulting state text is
             ' shown in the status.
             If GlobalVariables.FormAccess("الواتساب", False) Then
-                Dim started As SilaWhatsAppApplicationWorkerStartResult = SilaWhatsAppApplicationWorkerHost.EnsureStarted()
+                Dim started As SilaWhatsAppApplicationWorkerStartResult = VelratoWhatsAppApplicationWorkerHost.EnsureStarted()
                 _whatsAppState = If(started.IsRunning, "يعمل", "متوقف: " & started.DiagnosticCode)
             Else
                 _whatsAppState = "غير مرخص"
@@ -351,7 +351,7 @@ Friend NotInheritable Class SilaHeadlessCompanyHost
                 Log("STOP_REQUESTED")
                 ExitLoop(0) : Return
             End If
-            If IO.File.Exists(SilaServicePaths.UpdateLockPath(_installRoot)) Then
+            If IO.File.Exists(VelratoServicePaths.UpdateLockPath(_installRoot)) Then
                 Log("UPDATE_LOCK")
                 ExitLoop(0) : Return
             End If
@@ -429,7 +429,7 @@ Friend NotInheritable Class SilaHeadlessCompanyHost
             If String.IsNullOrEmpty(machine) Then Return False
             Dim decision As SilaOfflineLicenceDecision = SilaBranchStartupIdentity.GrantDecision(_database, _onlineRegistry, machine, True)
             If decision Is Nothing OrElse Not decision.Allowed Then Return False
-            SilaBranchLicence.MarkSeen(Nothing, _database, Date.UtcNow)
+            VelratoBranchLicence.MarkSeen(Nothing, _database, Date.UtcNow)
             Log("BRANCH_GRANT_HONOURED")
             Return True
         Catch ex As Exception
@@ -477,8 +477,8 @@ Friend NotInheritable Class SilaHeadlessCompanyHost
 
     Private Shared Sub StopCompany()
         ' Each step is isolated so that a failure in one does not skip the others.
-        Try : SilaBranchLocalCopyService.StopService() : Catch : End Try
-        Try : SilaWhatsAppApplicationWorkerHost.Stop() : Catch : End Try
+        Try : VelratoBranchLocalCopyService.StopService() : Catch : End Try
+        Try : VelratoWhatsAppApplicationWorkerHost.Stop() : Catch : End Try
         Try
             ' The wait is capped at 20 seconds. If the reset has not finished, shutdown still
             ' publishes "stopped". A faulted reset is caught and logged.
@@ -527,7 +527,7 @@ Friend NotInheritable Class SilaHeadlessCompanyHost
         End Try
         If _localCopyOnly AndAlso state = "تعمل" AndAlso String.IsNullOrEmpty(detail) Then detail = If(_onLocalCopy, "نسخة الفرع المحلية فقط؛ الشركة لا تجيب", "نسخة الفرع المحلية فقط")
         Dim companyStatus As New VelratoServiceCompanyStatus With {.Database = _database, .State = state, .Detail = If(detail, String.Empty), .ProcessId = Process.GetCurrentProcess().Id, .UpdatedUtc = Date.UtcNow, .Workers = workers}
-        SilaServicePaths.WriteJson(SilaServicePaths.CompanyStatusFile(_database), companyStatus)
+        VelratoServicePaths.WriteJson(VelratoServicePaths.CompanyStatusFile(_database), companyStatus)
         ' The running state is published every 30 seconds and is kept out of the log.
         If state <> "تعمل" Then Log("STATE " & state & " " & detail)
         ' A heartbeat is sent only when worker text exists, which means a running state outside
@@ -538,12 +538,12 @@ Friend NotInheritable Class SilaHeadlessCompanyHost
     End Sub
 
     Private Shared Sub Log(line As String)
-        SilaServicePaths.WriteLog("company-" & SilaServicePaths.CompanyKey(_database), line)
+        VelratoServicePaths.WriteLog("company-" & VelratoServicePaths.CompanyKey(_database), line)
     End Sub
 
 
     Private Shared Function Describe(ex As Exception) As String
-        Return SilaSqlDiagnostics.Describe(ex)
+        Return VelratoSqlDiagnostics.Describe(ex)
     End Function
 
     Private Shared Function HasFlag(args As ReadOnlyCollection(Of String), flag As String) As Boolean

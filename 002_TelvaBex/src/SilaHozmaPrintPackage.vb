@@ -382,7 +382,7 @@ Public NotInheritable Class SilaHozmaPrintService
         }
         ' The query already drops sold slabs and orders by BarcodeID. BuildPackage repeats both,
         ' so it is also correct for rows from other sources.
-        Dim data As DataSet = Await SilaReadOnlyDataLoader.ExecuteDataSetAsync(
+        Dim data As DataSet = Await VelratoReadOnlyDataLoader.ExecuteDataSetAsync(
             New String() {
                 "SELECT b.BarcodeID, b.ItemBarcode, b.Altol, b.Alard, ISNULL(b.BarcodeSale, 0) AS BarcodeSale, i.ItemName, i.ItemFullName FROM TblBarcode b INNER JOIN TblItem i ON i.ItemID = b.ItemID WHERE b.ItemID = @ItemID AND b.Alhozma = @Alhozma AND ISNULL(b.BarcodeSale, 0) = 0 ORDER BY b.BarcodeID"
             },

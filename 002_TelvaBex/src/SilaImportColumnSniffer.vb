@@ -128,7 +128,7 @@ Public NotInheritable Class SilaImportColumnSniffer
             If cell = "" Then Continue For
             measured.NonEmpty += 1
             totalLength += cell.Length
-            Dim digits = SilaImportValueParser.NormalizeDigits(cell)
+            Dim digits = VelratoImportValueParser.NormalizeDigits(cell)
             Dim code As String = Nothing
             Dim namePart As String = Nothing
             If digits.Length >= 2 AndAlso digits.Length <= 12 AndAlso
@@ -138,7 +138,7 @@ Public NotInheritable Class SilaImportColumnSniffer
                 measured.CodeName += 1
             End If
             Dim decimalValue As Decimal
-            If SilaImportValueParser.TryParseDecimal(cell, decimalValue) Then
+            If VelratoImportValueParser.TryParseDecimal(cell, decimalValue) Then
                 measured.Decimals += 1
                 If decimalValue <> 0 Then measured.NonZero += 1
             End If
@@ -146,7 +146,7 @@ Public NotInheritable Class SilaImportColumnSniffer
             ' Only cells containing "/" or "-" are tried as dates, so bare numbers are never
             ' counted as dates.
             If (cell.Contains("/") OrElse cell.Contains("-")) AndAlso
-               SilaImportValueParser.TryParseDate(cell, "", dateValue) Then
+               VelratoImportValueParser.TryParseDate(cell, "", dateValue) Then
                 measured.Dates += 1
             End If
         Next
@@ -176,7 +176,7 @@ Public NotInheritable Class SilaImportColumnSniffer
     Private Shared Function ValueAt(ByVal row As String(), ByVal index As Int32) As Decimal
         If row Is Nothing OrElse index >= row.Length Then Return 0D
         Dim value As Decimal
-        Return If(SilaImportValueParser.TryParseDecimal(row(index), value), value, 0D)
+        Return If(VelratoImportValueParser.TryParseDecimal(row(index), value), value, 0D)
     End Function
 
     Private NotInheritable Class Stats

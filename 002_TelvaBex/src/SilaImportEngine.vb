@@ -214,7 +214,7 @@ Public NotInheritable Class SilaImportEngine
                 If index < 0 OrElse index >= plan.Cells.Count Then Continue For
                 ' Only blank rows and out-of-range indexes are dropped here. Skip rows inside the
                 ' forced range still load.
-                If SilaImportClipboardParser.IsBlankRow(plan.Cells(index)) Then Continue For
+                If VelratoImportClipboardParser.IsBlankRow(plan.Cells(index)) Then Continue For
                 result.Add(index)
             Next
             Return result
@@ -237,7 +237,7 @@ Public NotInheritable Class SilaImportEngine
             ' counter.
             If index <= detection.HeaderRowIndex Then Continue For
             Dim cells = plan.Cells(index)
-            If SilaImportClipboardParser.IsBlankRow(cells) Then Continue For
+            If VelratoImportClipboardParser.IsBlankRow(cells) Then Continue For
             ' Each non-blank row lands in exactly one bucket: skip set first, then repeated
             ' header, then footer, then data.
             If plan.SkipRows.Contains(index) Then

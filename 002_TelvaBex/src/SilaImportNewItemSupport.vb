@@ -86,7 +86,7 @@ Friend NotInheritable Class SilaImportNewItemSupport
         If t = "" Then Return True
 
         Dim number As Long
-        If SilaImportValueParser.TryParseInteger(t, number) Then
+        If VelratoImportValueParser.TryParseInteger(t, number) Then
             If number >= 0 AndAlso number <= 4 Then
                 index = CInt(number)
                 Return True
@@ -125,7 +125,7 @@ Friend NotInheritable Class SilaImportNewItemSupport
         If row.HasValue("ItemMadeYear") Then
             ' Without a context, no preferred date format is passed. The parsed date is kept
             ' in Parsed for later reads.
-            If SilaImportValueParser.TryParseYearOrDate(row.GetText("ItemMadeYear"), If(context Is Nothing, "", context.PreferredDateFormat), madeYear) Then
+            If VelratoImportValueParser.TryParseYearOrDate(row.GetText("ItemMadeYear"), If(context Is Nothing, "", context.PreferredDateFormat), madeYear) Then
                 row.Parsed("ItemMadeYear") = madeYear
             Else
                 row.AddError("ItemMadeYear", "سنة الصنع: اكتب سنة (2024) أو تاريخًا.")
@@ -186,7 +186,7 @@ Friend NotInheritable Class SilaImportNewItemSupport
         If row.HasValue("Unit2Barcode") Then result.Add(Tuple.Create("Unit2Barcode", row.GetText("Unit2Barcode")))
         If row.HasValue("Unit3Barcode") Then result.Add(Tuple.Create("Unit3Barcode", row.GetText("Unit3Barcode")))
 
-        For Each extra In SilaImportValueParser.SplitMultiValues(row.GetText("ExtraBarcodes"))
+        For Each extra In VelratoImportValueParser.SplitMultiValues(row.GetText("ExtraBarcodes"))
             result.Add(Tuple.Create("ExtraBarcodes", extra))
         Next
 
@@ -256,7 +256,7 @@ Friend NotInheritable Class SilaImportNewItemSupport
     Friend Shared Function ResolveCurrency(currencies As Dictionary(Of String, Long), text As String) As Long
         If currencies Is Nothing Then Return 0
 
-        Dim t = SilaImportValueParser.NormalizeDigits(SilaImportTextNormalizer.Clean(text))
+        Dim t = VelratoImportValueParser.NormalizeDigits(SilaImportTextNormalizer.Clean(text))
 
         If t = "" Then Return 0
 
@@ -400,7 +400,7 @@ Friend NotInheritable Class SilaImportNewItemSupport
             })
         Next
 
-        request.AdditionalBarcodes.AddRange(SilaImportValueParser.SplitMultiValues(row.GetText("ExtraBarcodes")))
+        request.AdditionalBarcodes.AddRange(VelratoImportValueParser.SplitMultiValues(row.GetText("ExtraBarcodes")))
         request.CheckBarcodeUniqueness = True
     End Sub
 
@@ -472,7 +472,7 @@ Friend NotInheritable Class SilaImportNewItemSupport
         candidates = candidates.Where(Function(r) Not r.HasErrors).ToList()
         If candidates.Count = 0 Then Return
 
-        Dim resolver = New SilaItemCategoryPathResolver(SilaItemCategoryHierarchyService.Load(connection, Nothing))
+        Dim resolver = New SilaItemCategoryPathResolver(VelratoItemCategoryHierarchyService.Load(connection, Nothing))
         SilaItemImportProfile.AddCategoryPreview(candidates, resolver, preview)
 
         Dim categoryKeyByClientKey As New Dictionary(Of Guid, String)
@@ -610,7 +610,7 @@ Friend NotInheritable Class SilaImportNewItemSupport
 
             Using transaction = connection.BeginTransaction(IsolationLevel.ReadCommitted)
                 Try
-                    Dim snapshot = SilaItemCategoryHierarchyService.Load(connection, transaction)
+                    Dim snapshot = VelratoItemCategoryHierarchyService.Load(connection, transaction)
                     Dim freshPreview As New SilaImportLookupPreview()
                     ' Categories are resolved again against a snapshot read inside this
                     ' transaction. Clones are used so this check leaves the caller's rows
@@ -677,7 +677,7 @@ Friend NotInheritable Class SilaImportNewItemSupport
 
                                 Try
                                     Dim categoryID = SilaItemImportProfile.EnsureCategory(current, pathResolver, snapshot, cache, connection, transaction, context.SaveUser, nextParentOrder)
-                                    Dim created = SilaItemCreationService.CreateItemWithinTransaction(BuildNewItemRequest(current, categoryID, context, policy, currencies), connection, transaction)
+                                    Dim created = VelratoItemCreationService.CreateItemWithinTransaction(BuildNewItemRequest(current, categoryID, context, policy, currencies), connection, transaction)
 
                                     If Not created.IsSuccess Then
                                         rowError = created.UserMessage

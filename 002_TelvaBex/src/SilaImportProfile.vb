@@ -131,7 +131,7 @@ Public MustInherit Class SilaImportProfile
                 Select Case definition.ColumnType
                     Case SilaImportColumnType.Decimal
                         Dim parsed As Decimal
-                        If SilaImportValueParser.TryParseDecimal(cell, parsed) Then
+                        If VelratoImportValueParser.TryParseDecimal(cell, parsed) Then
                             row.Parsed(definition.FieldName) = parsed
                         Else
                             row.AddError(definition.FieldName, definition.Caption & ": رقم غير صالح.")
@@ -140,7 +140,7 @@ Public MustInherit Class SilaImportProfile
                         ' Integer columns store a Long in Parsed, so readers must unbox it as
                         ' Long, not Integer.
                         Dim parsed As Long
-                        If SilaImportValueParser.TryParseInteger(cell, parsed) Then
+                        If VelratoImportValueParser.TryParseInteger(cell, parsed) Then
                             row.Parsed(definition.FieldName) = parsed
                         Else
                             row.AddError(definition.FieldName, definition.Caption & ": رقم صحيح غير صالح.")
@@ -149,14 +149,14 @@ Public MustInherit Class SilaImportProfile
                         Dim parsed As Date
                         ' The context may be Nothing here, and then "" is passed as the preferred
                         ' date format.
-                        If SilaImportValueParser.TryParseDate(cell, If(context Is Nothing, "", context.PreferredDateFormat), parsed) Then
+                        If VelratoImportValueParser.TryParseDate(cell, If(context Is Nothing, "", context.PreferredDateFormat), parsed) Then
                             row.Parsed(definition.FieldName) = parsed
                         Else
                             row.AddError(definition.FieldName, definition.Caption & ": تاريخ غير صالح (يوم/شهر/سنة).")
                         End If
                     Case SilaImportColumnType.YesNo
                         Dim parsed As Boolean
-                        If SilaImportValueParser.TryParseYesNo(cell, parsed) Then
+                        If VelratoImportValueParser.TryParseYesNo(cell, parsed) Then
                             row.Parsed(definition.FieldName) = parsed
                         Else
                             row.AddError(definition.FieldName, definition.Caption & ": اكتب نعم أو لا.")

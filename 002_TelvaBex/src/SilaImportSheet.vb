@@ -137,7 +137,7 @@ Public NotInheritable Class SilaImportFileReader
             Next
         End If
         For rowIndex = 0 To raw.Count - 1
-            If SilaImportClipboardParser.IsBlankRow(raw(rowIndex)) Then Continue For
+            If VelratoImportClipboardParser.IsBlankRow(raw(rowIndex)) Then Continue For
             ' Blank rows are dropped first, so SkipRows holds the index the row is about to take
             ' in Cells, not its raw index.
             If duplicateRows.Contains(rowIndex) Then result.SkipRows.Add(result.Cells.Count)
@@ -164,7 +164,7 @@ Public NotInheritable Class SilaImportFileReader
             text = System.Text.Encoding.GetEncoding(1256).GetString(bytes)
         End Try
         Dim result As New SilaImportSheet With {.Name = System.IO.Path.GetFileNameWithoutExtension(path)}
-        For Each cells In SilaImportClipboardParser.Parse(text)
+        For Each cells In VelratoImportClipboardParser.Parse(text)
             ' For text input, SourceRows numbers the parsed rows in order, starting at 1.
             result.SourceRows.Add(result.Cells.Count + 1)
             result.Cells.Add(TrimTrailing(cells))
@@ -207,7 +207,7 @@ Public NotInheritable Class SilaImportBackupService
     Public Shared Function TryBackupBeforeImport(ByRef message As String) As Boolean
         message = ""
         Dim path = ""
-        If Not SilaBackupFolderService.BuildDatabaseBackupPath("BeforeImportExcel_", path, True, Nothing) Then
+        If Not VelratoBackupFolderService.BuildDatabaseBackupPath("BeforeImportExcel_", path, True, Nothing) Then
             message = "تعذر تحديد مجلد النسخ الاحتياطي."
             Return False
         End If
@@ -215,7 +215,7 @@ Public NotInheritable Class SilaImportBackupService
         ' An empty AccessPort selects the overloads without a port. A set name_sa then selects the
         ' one that passes credentials.
         If AccessPort = "" Then
-            If SilaConnectionSettings.name_sa <> "" Then
+            If VelratoConnectionSettings.name_sa <> "" Then
                 result = OBJ.BackupDataBase(ServerName, DataBaseName, UserID, UserPassword, path)
             Else
                 result = OBJ.BackupDataBase(ServerName, DataBaseName, path)

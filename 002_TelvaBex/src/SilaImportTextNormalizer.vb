@@ -64,7 +64,7 @@ Public NotInheritable Class SilaImportTextNormalizer
     End Function
 
     Public Shared Function HeaderKey(ByVal value As String) As String
-        Dim result As String = SilaCanonicalTerms.NormalizeArabic(LegacyTrim(Clean(value)))
+        Dim result As String = VelratoCanonicalTerms.NormalizeArabic(LegacyTrim(Clean(value)))
         ' Punctuation becomes a space before the article pass, so "(الاسم)" exposes "الاسم" after
         ' a space. Spaces are removed only afterwards, because the article match needs them.
         result = HeaderPunctuation.Replace(result, " ")
@@ -78,7 +78,7 @@ Public NotInheritable Class SilaImportTextNormalizer
     ''' Compare only keys of the same kind.
     ''' </summary>
     Public Shared Function LegacyHeaderKey(ByVal value As String) As String
-        Return SilaCanonicalTerms.NormalizeArabic(LegacyTrim(Clean(value))) _
+        Return VelratoCanonicalTerms.NormalizeArabic(LegacyTrim(Clean(value))) _
             .Replace(" ", "").Replace("_", "").Replace("-", "").Replace(":", "") _
             .ToLowerInvariant()
     End Function
@@ -92,11 +92,11 @@ Public NotInheritable Class SilaImportTextNormalizer
 
     Public Shared Function SimilarityKey(ByVal value As String) As String
         ' Only spaces are removed; punctuation, hyphens and articles remain.
-        Return SilaCanonicalTerms.NormalizeArabic(Clean(value)).Replace(" ", "").ToLowerInvariant()
+        Return VelratoCanonicalTerms.NormalizeArabic(Clean(value)).Replace(" ", "").ToLowerInvariant()
     End Function
 
     Public Shared Function TolerantKey(ByVal value As String) As String
-        Dim text As String = SilaCanonicalTerms.NormalizeArabic(Clean(value))
+        Dim text As String = VelratoCanonicalTerms.NormalizeArabic(Clean(value))
         text = HeaderPunctuation.Replace(text, " ")
         text = DefiniteArticle.Replace(text, "$1")
         ' No LegacyTrim and no colon removal here, so a colon survives, unlike in HeaderKey.
@@ -107,7 +107,7 @@ Public NotInheritable Class SilaImportTextNormalizer
         number = ""
         name = ""
 
-        Dim normalized As String = SilaImportValueParser.NormalizeDigits(Clean(value))
+        Dim normalized As String = VelratoImportValueParser.NormalizeDigits(Clean(value))
         If normalized = "" Then Return False
 
         Dim match As Match = NumberAndName.Match(normalized)

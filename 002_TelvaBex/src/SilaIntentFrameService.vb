@@ -9,7 +9,7 @@ Public NotInheritable Class SilaIntentFrameService
     Public Shared Function NormalizeIntentText(ByVal text As String) As String
         ' Digits are made Western so that Integer.TryParse with the invariant culture can read
         ' item numbers later.
-        Dim clean As String = SilaCanonicalTerms.NormalizeDigitsToWestern(SilaCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant().Trim())
+        Dim clean As String = VelratoCanonicalTerms.NormalizeDigitsToWestern(VelratoCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant().Trim())
         ' Runs of whitespace collapse to one space, so the cue phrases, which contain single
         ' spaces, still match.
         clean = Regex.Replace(clean, "\s+", " ").Trim()
@@ -52,7 +52,7 @@ Public NotInheritable Class SilaIntentFrameService
             deterministicResult.UsedDeterministic = True
             ' The frame is returned even when its intent has no registered route; ShouldUseRoute
             ' tells the caller whether to follow it.
-            deterministicResult.ShouldUseRoute = SilaRouteRegistry.IsKnownRoute(deterministicResult.Frame.IntentKey)
+            deterministicResult.ShouldUseRoute = VelratoRouteRegistry.IsKnownRoute(deterministicResult.Frame.IntentKey)
             LogFrame(logContext, deterministicResult, "deterministic")
             Return deterministicResult
         End If
@@ -191,7 +191,7 @@ Public NotInheritable Class SilaIntentFrameService
 
     Private Shared Function BuildFrameFromPlan(ByVal rawText As String, ByVal normalizedText As String, ByVal plan As SilaQueryPlan, ByVal decision As SilaSemanticDecision) As SilaIntentFrame
         Dim intentKey As String = MapPlanToIntentKey(plan, rawText, normalizedText)
-        Dim operationType As String = If(SilaRouteRegistry.IsWritePendingConfirmationRoute(intentKey), "write_pending_confirmation", "read_only")
+        Dim operationType As String = If(VelratoRouteRegistry.IsWritePendingConfirmationRoute(intentKey), "write_pending_confirmation", "read_only")
         Dim confidence As Decimal = 0.8D
         If plan IsNot Nothing AndAlso plan.Confidence.HasValue Then confidence = plan.Confidence.Value
         If decision IsNot Nothing AndAlso decision.Confidence.HasValue Then confidence = decision.Confidence.Value

@@ -584,11 +584,11 @@ Public NotInheritable Class SilaInventoryAtomicOperations
         ' The set-based path runs only when no classified stock procedure is installed, the switch
         ' is on, and the set-based read confirms it. Otherwise the per-item loop below runs.
         If changedItems.Count > 0 AndAlso Not hasClassifiedStockOwner AndAlso
-           SilaPostingPerformanceSwitches.SetBasedStock AndAlso
+           VelratoPostingPerformanceSwitches.SetBasedStock AndAlso
            RefreshStockScopeSetBased(changedItems, candidates, connection, transaction,
                                      invoice, sheet, includeDraft, allStores, movementSource, expiryReady) Then
             If refreshCost Then
-                If SilaPostingPerformanceSwitches.BatchedCost Then
+                If VelratoPostingPerformanceSwitches.BatchedCost Then
                     RefreshStockCostBatch(changedItems, connection, transaction)
                 Else
                     For Each item As Long In changedItems

@@ -91,7 +91,7 @@ Public NotInheritable Class SilaInventoryCountService
         End If
 
         Dim isImage = IsImagePayload(payload)
-        Dim extracted = SilaInvoiceItemInputExtractor.Extract(payload, logContext)
+        Dim extracted = VelratoInvoiceItemInputExtractor.Extract(payload, logContext)
         If extracted Is Nothing OrElse Not extracted.Success Then
             ' On extraction failure the draft stays under PendingItemsList, so the next message or
             ' file is still taken as the item list.
@@ -360,7 +360,7 @@ Public NotInheritable Class SilaInventoryCountService
             Else
                 Dim options = BuildSheetOptions(sheets)
                 Dim pending = SaveDraftSession(chatId, draft, PendingSheet, options)
-                Dim keyboard = SilaTelegramInlinePicker.BuildPicker(pending.SessionId, PendingSheet, options, logContext)
+                Dim keyboard = VelratoTelegramInlinePicker.BuildPicker(pending.SessionId, PendingSheet, options, logContext)
                 Return SilaProcessResult.CreateNeedUserPick("اختر دفتر التسويات الجردية:", keyboard, pending)
             End If
         End If
@@ -374,7 +374,7 @@ Public NotInheritable Class SilaInventoryCountService
                 Else
                     Dim options = ConvertOptions(If(resolution Is Nothing, Nothing, resolution.Suggestions), PendingStore)
                     Dim pending = SaveDraftSession(chatId, draft, PendingStore, options)
-                    Dim keyboard = SilaTelegramInlinePicker.BuildPicker(pending.SessionId, PendingStore, options, logContext)
+                    Dim keyboard = VelratoTelegramInlinePicker.BuildPicker(pending.SessionId, PendingStore, options, logContext)
                     Return SilaProcessResult.CreateNeedUserPick("اختر مخزن الجرد:", keyboard, pending)
                 End If
             Else
@@ -386,7 +386,7 @@ Public NotInheritable Class SilaInventoryCountService
                 Else
                     Dim options = BuildStoreOptions(stores)
                     Dim pending = SaveDraftSession(chatId, draft, PendingStore, options)
-                    Dim keyboard = SilaTelegramInlinePicker.BuildPicker(pending.SessionId, PendingStore, options, logContext)
+                    Dim keyboard = VelratoTelegramInlinePicker.BuildPicker(pending.SessionId, PendingStore, options, logContext)
                     Return SilaProcessResult.CreateNeedUserPick("اختر مخزن الجرد:", keyboard, pending)
                 End If
             End If
@@ -412,7 +412,7 @@ Public NotInheritable Class SilaInventoryCountService
                     draft.MissingLineIndex = i
                     Dim options = BuildItemOptions(line)
                     Dim pending = SaveDraftSession(chatId, draft, PendingItem, options)
-                    Dim keyboard = SilaTelegramInlinePicker.BuildPicker(pending.SessionId, PendingItem, options, logContext)
+                    Dim keyboard = VelratoTelegramInlinePicker.BuildPicker(pending.SessionId, PendingItem, options, logContext)
                     Return SilaProcessResult.CreateNeedUserPick("لم أجد الصنف:" & Environment.NewLine & "«" & line.ItemText & "»" & Environment.NewLine & "اكتب اسم الصنف الصحيح أو اختر من الاقتراحات.", keyboard, pending)
                 End If
             End If
@@ -510,7 +510,7 @@ Public NotInheritable Class SilaInventoryCountService
     ''' 2.5.
     ''' </summary>
     Private Shared Function ParseInventoryLine(rawLine As String) As VelratoInventoryCountLineDraft
-        Dim text = SilaCanonicalTerms.NormalizeDigitsToWestern((rawLine & "").Trim())
+        Dim text = VelratoCanonicalTerms.NormalizeDigitsToWestern((rawLine & "").Trim())
         ' Leading list numbering such as "1. " or "2)" is removed first so it is not taken as a
         ' quantity.
         text = Regex.Replace(text, "^\s*\d+\s*[\.\-\)]\s*", "").Trim()
@@ -693,7 +693,7 @@ WHERE ISNULL(i.Del,0)<>1 AND i.ItemID=@item_id"
                         ' Line values are recomputed from the locked balance and overwrite the
                         ' ones built at draft time, so the rows, totals and PDF written below all
                         ' use these figures.
-                        Dim calc = SilaInventoryCountCalculator.Calculate(bookBase, line.PhysicalQty.GetValueOrDefault(), line.UnitKmia, line.BaseUnitCost)
+                        Dim calc = VelratoInventoryCountCalculator.Calculate(bookBase, line.PhysicalQty.GetValueOrDefault(), line.UnitKmia, line.BaseUnitCost)
                         line.BookQty = Math.Round(bookBase / calc.UnitFactor, 3)
                         ' The calculator's base difference is negated so DifferenceQty keeps the
                         ' sign used everywhere else in this class: positive goes to KmiaShra and
@@ -1129,9 +1129,9 @@ WHERE h.ItemID=@item_id
 
     Private Shared Function BuildConfirmationKeyboard(sessionId As String, logContext As SilaAiLogContext) As InlineKeyboardMarkup
         Return New InlineKeyboardMarkup(New InlineKeyboardButton()() {
-            New InlineKeyboardButton() {SilaTelegramInlinePicker.BuildCallbackButton("تأكيد الحفظ", "inventory_confirm|" & sessionId & "|inventory_count_confirm|0", logContext)},
-            New InlineKeyboardButton() {SilaTelegramInlinePicker.BuildCallbackButton("تعديل الكمية", "inventory_edit|" & sessionId & "|inventory_count_confirm|0", logContext)},
-            New InlineKeyboardButton() {SilaTelegramInlinePicker.BuildCallbackButton("إلغاء", "inventory_cancel|" & sessionId & "|inventory_count_confirm|0", logContext)}})
+            New InlineKeyboardButton() {VelratoTelegramInlinePicker.BuildCallbackButton("تأكيد الحفظ", "inventory_confirm|" & sessionId & "|inventory_count_confirm|0", logContext)},
+            New InlineKeyboardButton() {VelratoTelegramInlinePicker.BuildCallbackButton("تعديل الكمية", "inventory_edit|" & sessionId & "|inventory_count_confirm|0", logContext)},
+            New InlineKeyboardButton() {VelratoTelegramInlinePicker.BuildCallbackButton("إلغاء", "inventory_cancel|" & sessionId & "|inventory_count_confirm|0", logContext)}})
     End Function
 
     ''' <summary>
@@ -1202,15 +1202,15 @@ WHERE h.ItemID=@item_id
     ''' receipts, invoices or reports override it.
     ''' </summary>
     Private Shared Function IsInventoryCountRequest(text As String) As Boolean
-        Dim t = SilaCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
+        Dim t = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
         If t = "" Then Return False
         If Not t.Contains("جرد") Then Return False
         If HasExplicitNonInventoryCountIntent(t) Then Return False
 
-        Dim hasInventoryContext = SilaCanonicalTerms.ContainsAny(t, {
+        Dim hasInventoryContext = VelratoCanonicalTerms.ContainsAny(t, {
             "صنف", "اصناف", "أصناف", "مخزون", "المخزون", "مخزن", "المخزن", "كمية", "الكميه", "الكمية"
         })
-        Dim hasCashContext = SilaCanonicalTerms.ContainsAny(t, {
+        Dim hasCashContext = VelratoCanonicalTerms.ContainsAny(t, {
             "خزينة", "الخزينة", "الخزائن", "الصندوق"
         })
         Return hasInventoryContext AndAlso (Not hasCashContext OrElse hasInventoryContext)
@@ -1220,7 +1220,7 @@ WHERE h.ItemID=@item_id
         Dim t = (text & "").Trim()
         If t = "" Then Return False
 
-        If HasExplicitNonInventoryCountIntent(SilaCanonicalTerms.NormalizeArabic(t).ToLowerInvariant()) Then
+        If HasExplicitNonInventoryCountIntent(VelratoCanonicalTerms.NormalizeArabic(t).ToLowerInvariant()) Then
             Return True
         End If
 
@@ -1234,10 +1234,10 @@ WHERE h.ItemID=@item_id
     Private Shared Function HasExplicitNonInventoryCountIntent(normalizedText As String) As Boolean
         Dim t = If(normalizedText, "")
         If t = "" Then Return False
-        If SilaCanonicalTerms.ContainsAny(t, {"قيد", "قيود", "قيد مالي", "قيد محاسبي"}) Then Return True
-        If SilaCanonicalTerms.ContainsAny(t, {"ايصال", "إيصال", "سند قبض", "سند دفع"}) Then Return True
-        If SilaCanonicalTerms.ContainsAny(t, {"فاتورة", "فواتير"}) Then Return True
-        If SilaCanonicalTerms.ContainsAny(t, {"حركة", "تقرير", "كشف", "اطبع", "طباعة", "طباعه"}) Then Return True
+        If VelratoCanonicalTerms.ContainsAny(t, {"قيد", "قيود", "قيد مالي", "قيد محاسبي"}) Then Return True
+        If VelratoCanonicalTerms.ContainsAny(t, {"ايصال", "إيصال", "سند قبض", "سند دفع"}) Then Return True
+        If VelratoCanonicalTerms.ContainsAny(t, {"فاتورة", "فواتير"}) Then Return True
+        If VelratoCanonicalTerms.ContainsAny(t, {"حركة", "تقرير", "كشف", "اطبع", "طباعة", "طباعه"}) Then Return True
         Return False
     End Function
 
@@ -1748,16 +1748,16 @@ ORDER BY SheetName, SheetID"
     ''' names.
     ''' </summary>
     Private Shared Function IsNoiseInventoryLine(text As String) As Boolean
-        Dim t = SilaCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
+        Dim t = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
         If t = "" Then Return True
         If t = "في" OrElse t = "من" OrElse t = "الى" OrElse t = "إلى" Then Return True
         If t.Contains("اجمالي") OrElse t.Contains("المجموع") OrElse t.Contains("الصافي") Then Return True
-        If SilaCanonicalTerms.ContainsAny(t, {"الصوره", "الصورة", "صوره", "صورة", "التاليه", "التالية", "التالي", "المرفق", "مرفق"}) Then Return True
+        If VelratoCanonicalTerms.ContainsAny(t, {"الصوره", "الصورة", "صوره", "صورة", "التاليه", "التالية", "التالي", "المرفق", "مرفق"}) Then Return True
         Return False
     End Function
 
     Private Shared Function HasQuantityEvidence(text As String) As Boolean
-        Dim t = SilaCanonicalTerms.NormalizeDigitsToWestern(If(text, ""))
+        Dim t = VelratoCanonicalTerms.NormalizeDigitsToWestern(If(text, ""))
         If t = "" Then Return False
         If Regex.IsMatch(t, "(?:كمية|الكميه|الكمية|كميه|عدد|جرده|جردها|qty|q|x|X|\*|×|/)\s*-?\d", RegexOptions.IgnoreCase) Then Return True
         If Regex.IsMatch(t, "\d") Then Return True
@@ -1766,18 +1766,18 @@ ORDER BY SheetName, SheetID"
 
     Private Shared Function TryParseDecimalValue(text As String, ByRef value As Decimal) As Boolean
         value = 0D
-        Dim t = SilaCanonicalTerms.NormalizeDigitsToWestern((text & "").Trim())
+        Dim t = VelratoCanonicalTerms.NormalizeDigitsToWestern((text & "").Trim())
         Dim m = Regex.Match(t, "-?\d+(?:[\.,]\d+)?")
         If m.Success Then
             value = ParseDecimalInvariant(m.Value)
             Return True
         End If
-        Return SilaCanonicalTerms.TryExtractLeadingNumber(t, value)
+        Return VelratoCanonicalTerms.TryExtractLeadingNumber(t, value)
     End Function
 
     Private Shared Function ParseDecimalInvariant(text As String) As Decimal
         Dim result As Decimal = 0D
-        Decimal.TryParse(SilaCanonicalTerms.NormalizeDigitsToWestern((text & "").Trim()).Replace(",", "."), NumberStyles.Any, CultureInfo.InvariantCulture, result)
+        Decimal.TryParse(VelratoCanonicalTerms.NormalizeDigitsToWestern((text & "").Trim()).Replace(",", "."), NumberStyles.Any, CultureInfo.InvariantCulture, result)
         Return result
     End Function
 

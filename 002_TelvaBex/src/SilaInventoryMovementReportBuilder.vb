@@ -107,7 +107,7 @@ Public NotInheritable Class SilaInventoryMovementReportBuilder
         End If
 
         For Each rawRow In projectedRawRows
-            Dim qty = SilaInventoryMovementSemantics.ResolveQuantities(
+            Dim qty = VelratoInventoryMovementSemantics.ResolveQuantities(
                 rawRow.CanonicalDocumentType,
                 rawRow.QuantityBase,
                 rawRow.IncomingQtyRaw,
@@ -286,7 +286,7 @@ Public NotInheritable Class SilaInventoryMovementReportBuilder
     Private Shared Function ResolveDocumentTypeLabel(rawRow As VelratoInventoryMovementRawRow) As String
         If rawRow Is Nothing Then Return ""
         If Not String.IsNullOrWhiteSpace(rawRow.DocumentTypeName) Then Return rawRow.DocumentTypeName
-        Return SilaInventoryMovementSemantics.GetEntry(rawRow.CanonicalDocumentType).DisplayName
+        Return VelratoInventoryMovementSemantics.GetEntry(rawRow.CanonicalDocumentType).DisplayName
     End Function
 
     ''' <summary>

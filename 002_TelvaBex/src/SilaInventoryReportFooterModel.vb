@@ -11,7 +11,7 @@ Public NotInheritable Class SilaInventoryReportFooterMetric
     Public ReadOnly Property DisplayText As String
         Get
             ' Produces "Caption: value", with the value formatted by FormatDecimal.
-            Return Caption & ": " & SilaInventoryReportFooterModel.FormatDecimal(Value, Format)
+            Return Caption & ": " & VelratoInventoryReportFooterModel.FormatDecimal(Value, Format)
         End Get
     End Property
 End Class

@@ -93,7 +93,7 @@ Friend NotInheritable Class SilaInventoryReportQueryPolicy
     ''' يحدد إمكانية رؤية المبالغ عبر صلاحية المستخدم الحالي.
     ''' </summary>
     Public Shared Function CanViewAmounts() As Boolean
-        Return SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts()
+        Return VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts()
     End Function
 
     ''' <summary>
@@ -320,7 +320,7 @@ Friend NotInheritable Class SilaInventoryReportQueryPolicy
                                                  sheetExpression As String,
                                                  ownerExpression As String,
                                                  Optional subject As SilaPermissionSubject = Nothing) As String
-        Dim userNo = If(subject Is Nothing, SilaWorkspaceAuthorizationService.CurrentUserNumber(), subject.UserNo)
+        Dim userNo = If(subject Is Nothing, VelratoWorkspaceAuthorizationService.CurrentUserNumber(), subject.UserNo)
         ' Access is denied by default: a negative user number or an empty resource yields "1=0",
         ' which matches no rows.
         If userNo < 0 OrElse String.IsNullOrWhiteSpace(resourceKey) Then Return "1=0"
@@ -360,7 +360,7 @@ Friend NotInheritable Class SilaInventoryReportQueryPolicy
                                                 documentTypes As IEnumerable(Of Integer),
                                                 receipt As Boolean,
                                                 Optional subject As SilaPermissionSubject = Nothing) As String
-        Dim userNo = If(subject Is Nothing, SilaWorkspaceAuthorizationService.CurrentUserNumber(), subject.UserNo)
+        Dim userNo = If(subject Is Nothing, VelratoWorkspaceAuthorizationService.CurrentUserNumber(), subject.UserNo)
         ' Unlike ResourceRowsPredicate, this returns text with a leading " AND ", so it can be
         ' appended straight onto a WHERE clause.
         If userNo < 0 OrElse documentTypes Is Nothing Then Return " AND 1=0"
@@ -384,7 +384,7 @@ Friend NotInheritable Class SilaInventoryReportQueryPolicy
     ''' يعتمد على رقم المستخدم لا على اسمه.
     ''' </summary>
     Public Shared Function CanShowOtherReportUsers(documentTypes As IEnumerable(Of Integer), receipt As Boolean, Optional selectedSheetId As Long = 0) As Boolean
-        Dim userNo = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim userNo = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         If userNo < 0 OrElse documentTypes Is Nothing Then Return False
         Dim scopedDocumentTypes = documentTypes.Distinct().ToArray()
         If selectedSheetId > 0 Then
@@ -538,9 +538,9 @@ Friend NotInheritable Class SilaInventoryReportQueryPolicy
         For Each row As DataRow In source.Rows
             If row.RowState = DataRowState.Deleted Then Continue For
             ' Rows with DocumentType 0 are skipped, but only when that column exists.
-            If source.Columns.Contains("DocumentType") AndAlso SilaInventoryReportFooterModel.ToDecimalSafe(row("DocumentType")) = 0D Then Continue For
+            If source.Columns.Contains("DocumentType") AndAlso VelratoInventoryReportFooterModel.ToDecimalSafe(row("DocumentType")) = 0D Then Continue For
 
-            Dim itemID = Convert.ToInt64(SilaInventoryReportFooterModel.ToDecimalSafe(row("ItemID")))
+            Dim itemID = Convert.ToInt64(VelratoInventoryReportFooterModel.ToDecimalSafe(row("ItemID")))
             Dim groupedRow As DataRow = Nothing
             If Not rows.TryGetValue(itemID, groupedRow) Then
                 ' The item name is taken from the first row seen for each ItemID.
@@ -548,9 +548,9 @@ Friend NotInheritable Class SilaInventoryReportQueryPolicy
                 rows.Add(itemID, groupedRow)
             End If
 
-            Dim inputQty = SilaInventoryReportFooterModel.ToDecimalSafe(row("KmiaShra"))
-            Dim outputQty = SilaInventoryReportFooterModel.ToDecimalSafe(row("KmiaPay"))
-            Dim amount = SilaInventoryReportFooterModel.ToDecimalSafe(row("Sum"))
+            Dim inputQty = VelratoInventoryReportFooterModel.ToDecimalSafe(row("KmiaShra"))
+            Dim outputQty = VelratoInventoryReportFooterModel.ToDecimalSafe(row("KmiaPay"))
+            Dim amount = VelratoInventoryReportFooterModel.ToDecimalSafe(row("Sum"))
             groupedRow("KmiaShra") = CDec(groupedRow("KmiaShra")) + inputQty
             groupedRow("KmiaPay") = CDec(groupedRow("KmiaPay")) + outputQty
             ' A row with both quantities adds its Sum to both totals. For example, KmiaShra 2,
@@ -573,12 +573,12 @@ Friend NotInheritable Class SilaInventoryReportQueryPolicy
         table.Columns("KmiaPay").ReadOnly = False
         ' The conversion happens in place, so running it twice on the same table divides twice.
         For Each row As DataRow In table.Rows
-            Dim divisor = SilaInventoryReportFooterModel.ToDecimalSafe(row("ReportUnitDivisor"))
+            Dim divisor = VelratoInventoryReportFooterModel.ToDecimalSafe(row("ReportUnitDivisor"))
             ' A divisor of 0 or less is treated as 1, which leaves quantities unchanged. Otherwise
             ' 24 with a divisor of 12 becomes 2.
             If divisor <= 0D Then divisor = 1D
-            row("KmiaShra") = SilaInventoryReportFooterModel.ToDecimalSafe(row("KmiaShra")) / divisor
-            row("KmiaPay") = SilaInventoryReportFooterModel.ToDecimalSafe(row("KmiaPay")) / divisor
+            row("KmiaShra") = VelratoInventoryReportFooterModel.ToDecimalSafe(row("KmiaShra")) / divisor
+            row("KmiaPay") = VelratoInventoryReportFooterModel.ToDecimalSafe(row("KmiaPay")) / divisor
         Next
     End Sub
 
@@ -600,7 +600,7 @@ Friend NotInheritable Class SilaInventoryReportQueryPolicy
         Dim parameters = New List(Of SqlParameter) From {New SqlParameter("@ReportBarcode", SqlDbType.NVarChar, -1) With {.Value = barcode.Trim()}}
         ' Has a 30-second timeout and cannot be cancelled. With ConfigureAwait(False), the code
         ' after the await may not run on the UI thread.
-        Dim table = Await SilaReadOnlyDataLoader.ExecuteDataTableAsync("SELECT TOP(1) ItemID FROM dbo.TblBarcode WHERE ItemBarcode=@ReportBarcode", parameters, 30, CancellationToken.None).ConfigureAwait(False)
+        Dim table = Await VelratoReadOnlyDataLoader.ExecuteDataTableAsync("SELECT TOP(1) ItemID FROM dbo.TblBarcode WHERE ItemBarcode=@ReportBarcode", parameters, 30, CancellationToken.None).ConfigureAwait(False)
         If table.Rows.Count = 0 OrElse table.Rows(0).IsNull("ItemID") Then Return 0L
         Return Convert.ToInt64(table.Rows(0)("ItemID"), CultureInfo.InvariantCulture)
     End Function

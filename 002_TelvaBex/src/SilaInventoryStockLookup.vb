@@ -26,8 +26,8 @@ Friend NotInheritable Class SilaInventoryStockLookup
 
     Private Shared Function CurrentIdentity() As String
         Return String.Join("|", {TelvaBexModule.OBJ.SQLconn.ConnectionString,
-                                 SilaWorkspaceAuthorizationService.CurrentUserNumber().ToString(CultureInfo.InvariantCulture),
-                                 SilaWorkspaceAuthorizationService.CurrentPermissionIdentity()})
+                                 VelratoWorkspaceAuthorizationService.CurrentUserNumber().ToString(CultureInfo.InvariantCulture),
+                                 VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity()})
     End Function
 
     Friend Function IsCurrent() As Boolean
@@ -54,7 +54,7 @@ Friend NotInheritable Class SilaInventoryStockLookup
                                         "CAST(0 AS decimal(18,3)) AS StoreMelsavelTempShra"
         Dim reservedJoins As String = String.Empty
         If SilaPermissionEvaluator.Evaluate("inventory.balance.access", False).ExecuteAllowed Then
-            Dim branchScope As String = SilaBranchScope.DocumentCondition("f.BranchID")
+            Dim branchScope As String = VelratoBranchScope.DocumentCondition("f.BranchID")
             Dim salesRows As String = SilaInventoryReportQueryPolicy.ResourceRowsPredicate("sales.invoice", "f.DocumentType", "f.SaveUser", Nothing)
             Dim purchaseRows As String = SilaInventoryReportQueryPolicy.ResourceRowsPredicate("purchases.order", "f.DocumentType", "f.SaveUser", Nothing)
             ' Reserved quantities come only from the work store and exclude waiting and deleted

@@ -343,7 +343,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
         If cost <> N(row, "ItemCost") OrElse total <> ExactCostTotal(row) OrElse
            (currencyTotal.HasValue AndAlso currencyTotal.Value <> N(row, "Sum")) Then
             Dim id = L(row, "IDNumber")
-            Dim change As New SilaInventoryValuationChange With {
+            Dim change As New VelratoInventoryValuationChange With {
                 .Row = row, .Cost = cost, .Total = total,
                 .OldCost = N(row, "ItemCost"), .OldTotal = ExactCostTotal(row),
                 .GrossCost = gross, .CurrencyTotal = currencyTotal}

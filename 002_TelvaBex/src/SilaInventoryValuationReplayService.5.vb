@@ -76,7 +76,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
                 Try
                     Dim bindings = ReadCountJournalBindingWithin(con, tx, L(change, "SourceFatoraID"), L(change, "SourceDocumentType"), L(change, "MovementID"))
                     preview.EffectiveJournalBindings.Merge(bindings, False, MissingSchemaAction.Add)
-                Catch ex As SilaCountJournalBindingException
+                Catch ex As VelratoCountJournalBindingException
                     preview.ReviewIssues.Add(New SilaManufacturingReviewIssue With {.Reason = ex.Reason, .MovementID = L(change, "MovementID"), .ItemID = L(change, "ItemID")})
                     preview.Blockers.Add("تعذر إثبات حسابات تصحيح الجرد المحفوظ: " & ex.Message)
                 End Try
@@ -94,7 +94,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
             If sourceRows.Rows.Count <> 1 Then Throw New DBConcurrencyException("تغير مصدر حساب مراجعة التصنيع.")
             Try
                 SilaInvoiceDocumentPostingService.EffectiveSourceInventoryAccount(con, tx, invoice, sheet, sourceRows.Rows(0), Nothing, False)
-            Catch ex As SilaCountJournalBindingException
+            Catch ex As VelratoCountJournalBindingException
                 preview.ReviewIssues.Add(New SilaManufacturingReviewIssue With {.Reason = ex.Reason, .MovementID = L(change, "MovementID"), .ItemID = L(change, "ItemID")})
                 preview.Blockers.Add("تعذر إثبات حساب المصدر المحفوظ: " & ex.Message)
             End Try

@@ -94,18 +94,18 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
                         ' The anchor folds in line, revision, date, time ticks and movement, so
                         ' any change to the count evidence changes it.
                         anchor = "memo:" & L(s, "JardSessionLineID").ToString(CultureInfo.InvariantCulture) & ":" & L(s, "CountRevision").ToString(CultureInfo.InvariantCulture) & ":" & beforeDate.ToString("yyyyMMdd", CultureInfo.InvariantCulture) & ":" & time.Ticks.ToString(CultureInfo.InvariantCulture) & ":" & beforeId.ToString(CultureInfo.InvariantCulture)
-                        Dim saved = SilaInventoryCountCalculator.Calculate(book, physical, loose, N(row, "ItemCost"))
+                        Dim saved = VelratoInventoryCountCalculator.Calculate(book, physical, loose, N(row, "ItemCost"))
                         If Not row.Table.Columns.Contains("JardRawCountKmia") OrElse row.IsNull("JardRawCountKmia") OrElse N(row, "JardRawCountKmia") <> saved.PhysicalBaseQuantity Then Throw New InvalidOperationException("العد الخام المحفوظ لا يطابق مصدره.")
                     Else
                         Throw New InvalidOperationException("لا يوجد شاهد عد مادي محفوظ مؤهل لهذا الجرد.")
                     End If
-                    Dim saved2 = SilaInventoryCountCalculator.Calculate(book, physical, loose, N(row, "ItemCost")), oldActual = N(row, "KmiaShra") - N(row, "KmiaPay")
+                    Dim saved2 = VelratoInventoryCountCalculator.Calculate(book, physical, loose, N(row, "ItemCost")), oldActual = N(row, "KmiaShra") - N(row, "KmiaPay")
                     ' The stored movement must equal the negated difference from the saved count,
                     ' or the replay would start from a mismatched base.
                     If -saved2.DifferenceBaseQuantity <> oldActual Then Throw New InvalidOperationException("كمية حركة الجرد لا تطابق العد المادي المحفوظ.")
                     ' Replays the count with the book quantity shifted by earlier stock changes.
                     ' Physical quantity stays fixed, so the adjustment absorbs the shift.
-                    Dim actual = -SilaInventoryCountCalculator.Calculate(book + stockChanged, physical, loose, N(row, "ItemCost")).DifferenceBaseQuantity
+                    Dim actual = -VelratoInventoryCountCalculator.Calculate(book + stockChanged, physical, loose, N(row, "ItemCost")).DifferenceBaseQuantity
                     c.CountQuantities(rowId) = actual : c.CountAnchors(rowId) = anchor
                     If CDate(row("DocumentDate")).Date > c.EffectiveDate Then c.EffectiveDate = CDate(row("DocumentDate")).Date
                     qtyChanges.Add(New EffectiveQuantityChange() With {.Row = row, .Difference = actual - oldActual})

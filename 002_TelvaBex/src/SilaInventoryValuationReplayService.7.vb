@@ -117,7 +117,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
             Dim binding As DataTable
             Try
                 binding = ReadZeroCountBindingWithin(con, tx, lineID)
-            Catch ex As SilaCountJournalBindingException
+            Catch ex As VelratoCountJournalBindingException
                 ' A line whose binding cannot be read stays unplanned, so the caller's coverage
                 ' loop can still flag it for review.
                 Continue For
@@ -126,10 +126,10 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
             Dim unitKmia = N(row, "UnitKmia"), itemCost = N(row, "ItemCost")
             ' Only counts whose saved book and physical quantities already agree get a generated
             ' correction. Any other count is left to the coverage check.
-            If SilaInventoryCountCalculator.Calculate(bookKmia, physicalKmia, unitKmia, itemCost).DifferenceBaseQuantity <> 0D Then Continue For
+            If VelratoInventoryCountCalculator.Calculate(bookKmia, physicalKmia, unitKmia, itemCost).DifferenceBaseQuantity <> 0D Then Continue For
             ' The book quantity is shifted by the replayed day difference, and the recalculated
             ' difference is negated to give the correction quantity.
-            Dim replayDifference = -SilaInventoryCountCalculator.Calculate(bookKmia + dayDifference, physicalKmia, unitKmia, itemCost).DifferenceBaseQuantity
+            Dim replayDifference = -VelratoInventoryCountCalculator.Calculate(bookKmia + dayDifference, physicalKmia, unitKmia, itemCost).DifferenceBaseQuantity
             ' The key is the negated line ID. lineID is positive here, so the key is always
             ' negative. It indexes CountQuantities, CountAnchors, ReplayValues and the ZeroCounts
             ' plan for this count.

@@ -44,30 +44,30 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
         ' must therefore own a Serializable transaction on this same connection.
         If tx Is Nothing OrElse tx.Connection IsNot con OrElse tx.IsolationLevel <> IsolationLevel.Serializable Then Throw New InvalidOperationException("يلزم مالك معاملة التصنيع المتسلسلة.")
         Dim headers = Query(con, tx, "SELECT f.*,s.DocumentType AS CostFormType,ISNULL(s.StopFatoraQaid,0) AS CostStopQaid,ISNULL(s.StopFatoraCostSale,0) AS CostStopSale,ISNULL(s.TreeID_CostSale,0) AS CostSaleTree FROM dbo.TblFatora f WITH(HOLDLOCK) JOIN dbo.TblSheet s WITH(HOLDLOCK) ON s.SheetID=f.DocumentType WHERE f.FatoraID=@invoice AND f.DocumentType=@sheet", "@invoice", invoice, "@sheet", sheet)
-        If headers.Rows.Count <> 1 Then Throw New SilaCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "رأس المستند اللاحق غير فريد.")
+        If headers.Rows.Count <> 1 Then Throw New VelratoCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "رأس المستند اللاحق غير فريد.")
         Dim hd = headers.Rows(0)
         Dim formType As Long = L(hd, "CostFormType")
         Dim qaid As Long = L(hd, "QaidID")
         ' Only form types 1, 3 and 14 carry cost legs that can be proven here. A null wait or
         ' delete flag is rejected rather than read as zero.
-        If (formType <> 1 AndAlso formType <> 3 AndAlso formType <> 14) OrElse hd.IsNull("DocumentWait") OrElse hd.IsNull("Del") OrElse L(hd, "DocumentWait") <> 0 OrElse L(hd, "Del") <> 0 OrElse qaid <= 0 Then Throw New SilaCountJournalBindingException(SilaManufacturingReviewReason.MissingCostJournal, "لا يوجد قيد تكلفة محفوظ صالح للمستند اللاحق لإثبات حساباته.")
+        If (formType <> 1 AndAlso formType <> 3 AndAlso formType <> 14) OrElse hd.IsNull("DocumentWait") OrElse hd.IsNull("Del") OrElse L(hd, "DocumentWait") <> 0 OrElse L(hd, "Del") <> 0 OrElse qaid <= 0 Then Throw New VelratoCountJournalBindingException(SilaManufacturingReviewReason.MissingCostJournal, "لا يوجد قيد تكلفة محفوظ صالح للمستند اللاحق لإثبات حساباته.")
         ' When the sheet suppresses its journal, or cost-of-sale posting for types 1 and 3, no leg
         ' exists to prove the accounts.
-        If L(hd, "CostStopQaid") = 1 OrElse (formType <> 14 AndAlso L(hd, "CostStopSale") = 1) Then Throw New SilaCountJournalBindingException(SilaManufacturingReviewReason.MissingCostJournal, "دفتر المستند اللاحق لا ينشئ قيد تكلفة يثبت حساباته.")
+        If L(hd, "CostStopQaid") = 1 OrElse (formType <> 14 AndAlso L(hd, "CostStopSale") = 1) Then Throw New VelratoCountJournalBindingException(SilaManufacturingReviewReason.MissingCostJournal, "دفتر المستند اللاحق لا ينشئ قيد تكلفة يثبت حساباته.")
         Dim hv = Query(con, tx, "SELECT * FROM dbo.TblFatoraHaraka WITH(HOLDLOCK) WHERE IDNumber=@id AND FatoraID=@invoice AND DocumentType=@sheet", "@id", movement, "@invoice", invoice, "@sheet", sheet)
         ' Throws InvalidOperationException rather than the binding exception, so an outdated
         ' schema stops processing instead of being filed for review.
         RequireCountBindingColumns(hv, "IDNumber", "StoreID", "IsEntajRow")
-        If hv.Rows.Count <> 1 OrElse L(hv.Rows(0), "StoreID") <= 0 Then Throw New SilaCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "حركة المستند اللاحق أو مخزنها غير ثابت.")
+        If hv.Rows.Count <> 1 OrElse L(hv.Rows(0), "StoreID") <= 0 Then Throw New VelratoCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "حركة المستند اللاحق أو مخزنها غير ثابت.")
         Dim hvr = hv.Rows(0)
         Dim store As Long = L(hvr, "StoreID")
         ' The rate is checked only when the column exists, and must then be exactly 1.
-        If hv.Columns.Contains("CurrSarf") AndAlso N(hvr, "CurrSarf") <> 1D Then Throw New SilaCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "حركة المستند اللاحق بصرف عملة مختلف عن الأساسية؛ تُراجع قبل تصحيح أثرها.")
+        If hv.Columns.Contains("CurrSarf") AndAlso N(hvr, "CurrSarf") <> 1D Then Throw New VelratoCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "حركة المستند اللاحق بصرف عملة مختلف عن الأساسية؛ تُراجع قبل تصحيح أثرها.")
 
         Dim qaidh = Query(con, tx, "SELECT * FROM dbo.TblQaidNo WITH(HOLDLOCK) WHERE QaidID=@id", "@id", qaid)
         RequireCountBindingColumns(qaidh, "QaidID", "DocumentID", "DocumentType", "DocumentWait", "Del")
         ' The journal header must point back to this same document and be posted and not deleted.
-        If qaidh.Rows.Count <> 1 OrElse L(qaidh.Rows(0), "DocumentID") <> invoice OrElse L(qaidh.Rows(0), "DocumentType") <> sheet OrElse L(qaidh.Rows(0), "DocumentWait") <> 0 OrElse L(qaidh.Rows(0), "Del") <> 0 Then Throw New SilaCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "قيد المستند اللاحق لا يطابق مصدره المحفوظ.")
+        If qaidh.Rows.Count <> 1 OrElse L(qaidh.Rows(0), "DocumentID") <> invoice OrElse L(qaidh.Rows(0), "DocumentType") <> sheet OrElse L(qaidh.Rows(0), "DocumentWait") <> 0 OrElse L(qaidh.Rows(0), "Del") <> 0 Then Throw New VelratoCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "قيد المستند اللاحق لا يطابق مصدره المحفوظ.")
         ' Del is tested with ISNULL here, but the leg checks below still reject a null Del on a
         ' tracked leg.
         Dim legs = Query(con, tx, "SELECT * FROM dbo.TblQaid WITH(HOLDLOCK) WHERE QaidID=@qaid AND DocumentID=@invoice AND DocumentType=@sheet AND ISNULL(Del,0)=0 ORDER BY IDNumber", "@qaid", qaid, "@invoice", invoice, "@sheet", sheet)
@@ -80,15 +80,15 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
         Dim expectedLegs As Long = 2
         If formType = 14 Then
             expectedLegs = 1
-            If roles.Rows.Count = 0 Then Throw New SilaCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "مذكرة تصنيع لاحقة بلا هويات أطراف موثقة.")
+            If roles.Rows.Count = 0 Then Throw New VelratoCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "مذكرة تصنيع لاحقة بلا هويات أطراف موثقة.")
             Dim ownerIsEntaj = L(hvr, "IsEntajRow") = 1
             ' The inventory leg must be the single role 1 row on the same side (output or raw
             ' material) as the movement being corrected.
             Dim inventoryRows = roles.Rows.Cast(Of DataRow)().Where(Function(role) CType(L(role, "Role"), Long) = 1 AndAlso CBool(L(role, "IsEntajRow")) = ownerIsEntaj).ToList()
-            If inventoryRows.Count <> 1 Then Throw New SilaCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "طرف مخزون المذكرة اللاحقة لا يثبت حسابًا واحدًا لهذه الحركة.")
+            If inventoryRows.Count <> 1 Then Throw New VelratoCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "طرف مخزون المذكرة اللاحقة لا يثبت حسابًا واحدًا لهذه الحركة.")
             ' Invariant formatting keeps the numeric filter free of group separators.
             Dim inventoryLine = legs.Select("IDNumber=" & L(inventoryRows(0), "JournalLineID").ToString(Globalization.CultureInfo.InvariantCulture))
-            If inventoryLine.Length <> 1 Then Throw New SilaCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "طرف مخزون المذكرة اللاحقة غير موجود في قيدها.")
+            If inventoryLine.Length <> 1 Then Throw New VelratoCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "طرف مخزون المذكرة اللاحقة غير موجود في قيدها.")
             inventory = inventoryLine(0)
         Else
             Dim storeRows As New List(Of DataRow)
@@ -113,7 +113,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
                 Dim costColumn = If(formType = 1, "da", "ma")
                 Dim costTree = L(headers.Rows(0), "CostSaleTree")
                 Dim treeNumber = Query(con, tx, "SELECT StoreTreeID FROM dbo.TblStore WITH(HOLDLOCK) WHERE StoreID=@store", "@store", store)
-                If costTree <= 0 OrElse treeNumber.Rows.Count <> 1 OrElse L(treeNumber.Rows(0), "StoreTreeID") <= 0 Then Throw New SilaCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "حساب مخزن المستند اللاحق أو حساب تكلفة مبيعاته غير محدد.")
+                If costTree <= 0 OrElse treeNumber.Rows.Count <> 1 OrElse L(treeNumber.Rows(0), "StoreTreeID") <= 0 Then Throw New VelratoCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "حساب مخزن المستند اللاحق أو حساب تكلفة مبيعاته غير محدد.")
                 Dim storeTree = L(treeNumber.Rows(0), "StoreTreeID")
                 For Each leg As DataRow In legs.Rows
                     If L(leg, "TreeID") = costTree AndAlso N(leg, storeColumn) > 0 AndAlso N(leg, costColumn) = 0 Then
@@ -124,7 +124,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
                 Next
             End If
             ' Exactly one cost leg and one store leg are required. Any other count is ambiguous.
-            If costRows.Count <> 1 OrElse storeRows.Count <> 1 Then Throw New SilaCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "أطراف تكلفة المستند اللاحق لا تثبت حساب المخزن والتكلفة دون غموض.")
+            If costRows.Count <> 1 OrElse storeRows.Count <> 1 Then Throw New VelratoCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "أطراف تكلفة المستند اللاحق لا تثبت حساب المخزن والتكلفة دون غموض.")
             variance = costRows(0) : inventory = storeRows(0)
         End If
 
@@ -132,19 +132,19 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
         If variance IsNot Nothing Then track.Add(variance)
         For Each side In track
             For Each c In New String() {"QaidID", "TreeID", "CurrID", "CurrSarf", "ma", "da", "Currma", "Currda", "DocumentWait", "Del"}
-                If side.IsNull(c) Then Throw New SilaCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "طرف قيد المستند اللاحق غير مكتمل.")
+                If side.IsNull(c) Then Throw New VelratoCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "طرف قيد المستند اللاحق غير مكتمل.")
             Next
             ' Each tracked leg must be one-sided, positive, at rate 1 and with currency amounts
             ' equal to base amounts. For example, ma=250, da=0, Currma=250 passes, but ma=250 with
             ' da=10 is rejected.
-            If L(side, "QaidID") <> qaid OrElse L(side, "TreeID") <= 0 OrElse L(side, "CurrID") <= 0 OrElse N(side, "CurrSarf") <> 1D OrElse L(side, "DocumentWait") <> 0 OrElse L(side, "Del") <> 0 OrElse N(side, "ma") < 0 OrElse N(side, "da") < 0 OrElse N(side, "ma") + N(side, "da") <= 0 OrElse (N(side, "ma") > 0 AndAlso N(side, "da") > 0) OrElse N(side, "ma") <> N(side, "Currma") OrElse N(side, "da") <> N(side, "Currda") Then Throw New SilaCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "طرف قيد المستند اللاحق لا يطابق الكاتب الأصلي.")
+            If L(side, "QaidID") <> qaid OrElse L(side, "TreeID") <= 0 OrElse L(side, "CurrID") <= 0 OrElse N(side, "CurrSarf") <> 1D OrElse L(side, "DocumentWait") <> 0 OrElse L(side, "Del") <> 0 OrElse N(side, "ma") < 0 OrElse N(side, "da") < 0 OrElse N(side, "ma") + N(side, "da") <= 0 OrElse (N(side, "ma") > 0 AndAlso N(side, "da") > 0) OrElse N(side, "ma") <> N(side, "Currma") OrElse N(side, "da") <> N(side, "Currda") Then Throw New VelratoCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "طرف قيد المستند اللاحق لا يطابق الكاتب الأصلي.")
         Next
         Dim classifications() As String = {"TreeCostID", "CurrID", "CurrSarf", "GarmetraAmalID", "GarmetraAmalHarakaType", "ProjectID", "ProjectItemID", "BranchID"}
         If variance IsNot Nothing Then
             For Each c In classifications
                 ' Object.Equals treats two DBNull values as equal but DBNull and a value as
                 ' different. Dimension columns absent from the legs are not compared.
-                If legs.Columns.Contains(c) AndAlso Not Object.Equals(variance(c), inventory(c)) Then Throw New SilaCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "أبعاد طرفي تكلفة المستند اللاحق لا تثبت ربطًا واحدًا.")
+                If legs.Columns.Contains(c) AndAlso Not Object.Equals(variance(c), inventory(c)) Then Throw New VelratoCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "أبعاد طرفي تكلفة المستند اللاحق لا تثبت ربطًا واحدًا.")
             Next
         End If
         Dim result As New DataTable
@@ -183,7 +183,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
                 Dim binding = ReadCostLegBindingWithin(con, tx, L(row, "SourceFatoraID"), L(row, "SourceDocumentType"), L(row, "MovementID"))
                 ' Both the journal leg and the stock movement must be in the manufacturing note's
                 ' currency.
-                If jobCurrency <= 0 OrElse L(binding.Rows(0), "CurrID") <> jobCurrency OrElse L(binding.Rows(0), "RowCurrID") <> jobCurrency Then Throw New SilaCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "عملة قيد المستند اللاحق تخالف عملة مذكرة التصنيع.")
+                If jobCurrency <= 0 OrElse L(binding.Rows(0), "CurrID") <> jobCurrency OrElse L(binding.Rows(0), "RowCurrID") <> jobCurrency Then Throw New VelratoCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "عملة قيد المستند اللاحق تخالف عملة مذكرة التصنيع.")
                 ' MissingSchemaAction.Add lets the first binding define the target's columns.
                 ' Later bindings with extra dimension columns widen it.
                 result.EffectiveJournalBindings.Merge(binding, False, MissingSchemaAction.Add)
@@ -196,7 +196,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
                     ' failed never reach this sum.
                     costImpact(key) = If(costImpact.ContainsKey(key), costImpact(key), 0D) + N(row, "PendingValue")
                 End If
-            Catch ex As SilaCountJournalBindingException
+            Catch ex As VelratoCountJournalBindingException
                 result.ReviewIssues.Add(New SilaManufacturingReviewIssue With {.Reason = ex.Reason, .MovementID = L(row, "MovementID"), .ItemID = L(row, "ItemID")})
                 result.Blockers.Add("تعذر إثبات حسابات تصحيح تكلفة الحركة اللاحقة: " & ex.Message)
             End Try
@@ -214,19 +214,19 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
         ' column is therefore reported as a historical review issue instead of a SQL error.
         Dim capability = Query(con, tx, "SELECT COUNT(*) FROM sys.columns WHERE object_id=OBJECT_ID(N'dbo.TblItemJardMemo') AND name IN(N'ProofInventoryTreeID',N'ProofVarianceTreeID',N'ProofCurrID')")
         If Convert.ToInt32(capability.Rows(0)(0), Globalization.CultureInfo.InvariantCulture) <> 3 Then
-            Throw New SilaCountJournalBindingException(SilaManufacturingReviewReason.MissingHistoricalCountBinding, "العد المحفوظ بلا فرق لا يثبت حسابات تصحيحه تاريخيًا؛ يلزم إثبات تاريخي للمراجعة.")
+            Throw New VelratoCountJournalBindingException(SilaManufacturingReviewReason.MissingHistoricalCountBinding, "العد المحفوظ بلا فرق لا يثبت حسابات تصحيحه تاريخيًا؛ يلزم إثبات تاريخي للمراجعة.")
         End If
         Dim rows = Query(con, tx, "SELECT l.JardSessionLineID,l.SessionID,l.ItemID,l.StoreID,l.Del AS LineDeleted,l.JardDone,l.CalcVersion,l.CountRevision,m.JardSessionID,m.SheetID,m.DocumentType AS MemoDocumentType,m.FatoraID AS MemoFatoraID,m.QaidID AS MemoQaidID,m.StoreID AS MemoStoreID,m.TreeCostID AS MemoTreeCostID,m.SessionStatus,m.Del AS MemoDeleted,ISNULL(m.StopFatoraQaid,0) AS MemoStopQaid,ISNULL(m.ProofInventoryTreeID,0) AS ProofInv,ISNULL(m.ProofVarianceTreeID,0) AS ProofVar,ISNULL(m.ProofCurrID,0) AS ProofCurr,s.DocumentType AS SheetFormType FROM dbo.TblItemJardMemoLine l WITH(HOLDLOCK) JOIN dbo.TblItemJardMemo m WITH(HOLDLOCK) ON m.JardSessionID=l.SessionID LEFT JOIN dbo.TblSheet s WITH(HOLDLOCK) ON s.SheetID=m.SheetID WHERE l.JardSessionLineID=@line", "@line", jardSessionLineId)
-        If rows.Rows.Count <> 1 Then Throw New SilaCountJournalBindingException(SilaManufacturingReviewReason.MissingHistoricalCountBinding, "العد المحفوظ بلا فرق لا يثبت حسابات تصحيحه تاريخيًا؛ يلزم إثبات تاريخي للمراجعة.")
+        If rows.Rows.Count <> 1 Then Throw New VelratoCountJournalBindingException(SilaManufacturingReviewReason.MissingHistoricalCountBinding, "العد المحفوظ بلا فرق لا يثبت حسابات تصحيحه تاريخيًا؛ يلزم إثبات تاريخي للمراجعة.")
         Dim r = rows.Rows(0)
-        If (New String() {"SessionStatus", "MemoDeleted", "LineDeleted", "JardDone", "CalcVersion", "CountRevision", "MemoFatoraID", "MemoQaidID", "StoreID", "MemoStoreID", "SheetID", "MemoDocumentType"}).Any(Function(c) r.IsNull(c)) Then Throw New SilaCountJournalBindingException(SilaManufacturingReviewReason.MissingHistoricalCountBinding, "العد المحفوظ بلا فرق لا يثبت حسابات تصحيحه تاريخيًا؛ يلزم إثبات تاريخي للمراجعة.")
+        If (New String() {"SessionStatus", "MemoDeleted", "LineDeleted", "JardDone", "CalcVersion", "CountRevision", "MemoFatoraID", "MemoQaidID", "StoreID", "MemoStoreID", "SheetID", "MemoDocumentType"}).Any(Function(c) r.IsNull(c)) Then Throw New VelratoCountJournalBindingException(SilaManufacturingReviewReason.MissingHistoricalCountBinding, "العد المحفوظ بلا فرق لا يثبت حسابات تصحيحه تاريخيًا؛ يلزم إثبات تاريخي للمراجعة.")
         ' A zero-difference count posts no invoice or journal, so both must be 0. Its accounts
         ' come only from the proof columns, which must be positive and distinct.
-        If r.IsNull("SheetFormType") OrElse L(r, "SheetFormType") <> 24 OrElse Convert.ToString(r("SessionStatus"), Globalization.CultureInfo.InvariantCulture) <> "Approved" OrElse L(r, "MemoDeleted") <> 0 OrElse L(r, "LineDeleted") <> 0 OrElse L(r, "JardDone") <> 1 OrElse L(r, "CalcVersion") <> 3 OrElse L(r, "CountRevision") <= 0 OrElse L(r, "MemoFatoraID") <> 0 OrElse L(r, "MemoQaidID") <> 0 OrElse L(r, "MemoDocumentType") <> L(r, "SheetID") OrElse L(r, "StoreID") <= 0 OrElse L(r, "StoreID") <> L(r, "MemoStoreID") OrElse L(r, "MemoStopQaid") = 1 OrElse L(r, "ProofInv") <= 0 OrElse L(r, "ProofVar") <= 0 OrElse L(r, "ProofCurr") <= 0 OrElse L(r, "ProofInv") = L(r, "ProofVar") Then Throw New SilaCountJournalBindingException(SilaManufacturingReviewReason.MissingHistoricalCountBinding, "العد المحفوظ بلا فرق لا يثبت حسابات تصحيحه تاريخيًا؛ يلزم إثبات تاريخي للمراجعة.")
+        If r.IsNull("SheetFormType") OrElse L(r, "SheetFormType") <> 24 OrElse Convert.ToString(r("SessionStatus"), Globalization.CultureInfo.InvariantCulture) <> "Approved" OrElse L(r, "MemoDeleted") <> 0 OrElse L(r, "LineDeleted") <> 0 OrElse L(r, "JardDone") <> 1 OrElse L(r, "CalcVersion") <> 3 OrElse L(r, "CountRevision") <= 0 OrElse L(r, "MemoFatoraID") <> 0 OrElse L(r, "MemoQaidID") <> 0 OrElse L(r, "MemoDocumentType") <> L(r, "SheetID") OrElse L(r, "StoreID") <= 0 OrElse L(r, "StoreID") <> L(r, "MemoStoreID") OrElse L(r, "MemoStopQaid") = 1 OrElse L(r, "ProofInv") <= 0 OrElse L(r, "ProofVar") <= 0 OrElse L(r, "ProofCurr") <= 0 OrElse L(r, "ProofInv") = L(r, "ProofVar") Then Throw New VelratoCountJournalBindingException(SilaManufacturingReviewReason.MissingHistoricalCountBinding, "العد المحفوظ بلا فرق لا يثبت حسابات تصحيحه تاريخيًا؛ يلزم إثبات تاريخي للمراجعة.")
         Dim trees = Query(con, tx, "SELECT COUNT(*) FROM dbo.TblTree WITH(HOLDLOCK) WHERE TreeID IN(@a,@b) AND ISNULL(Del,0)<>1", "@a", L(r, "ProofInv"), "@b", L(r, "ProofVar"))
         ' The proof IDs were shown to differ, so exactly two rows means both accounts exist and
         ' are not deleted.
-        If Convert.ToInt32(trees.Rows(0)(0), Globalization.CultureInfo.InvariantCulture) <> 2 Then Throw New SilaCountJournalBindingException(SilaManufacturingReviewReason.MissingHistoricalCountBinding, "العد المحفوظ بلا فرق لا يثبت حسابات تصحيحه تاريخيًا؛ يلزم إثبات تاريخي للمراجعة.")
+        If Convert.ToInt32(trees.Rows(0)(0), Globalization.CultureInfo.InvariantCulture) <> 2 Then Throw New VelratoCountJournalBindingException(SilaManufacturingReviewReason.MissingHistoricalCountBinding, "العد المحفوظ بلا فرق لا يثبت حسابات تصحيحه تاريخيًا؛ يلزم إثبات تاريخي للمراجعة.")
         ' TOP(0) returns only the schema, so the dimension columns get the same types as document
         ' bindings and the two kinds merge cleanly.
         Dim schema = Query(con, tx, "SELECT TOP(0) * FROM dbo.TblQaid")

@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 
 Partial Public NotInheritable Class SilaInventoryValuationReplayService
     Friend Shared Sub ApplyPlannedValuesWithin(con As SqlConnection, tx As SqlTransaction, preview As VelratoInventoryValuationPreview, costAsLastPurchase As Boolean, userID As Long, invoice As Long, sheet As Long, inPlaceOnly As Boolean, Optional allowLockedJournalRewrite As Boolean = False)
-        Dim progress = SilaValuationProgress.StartStage("جارٍ ترصيد الحركات اللاحقة", preview.Values.Count)
+        Dim progress = VelratoValuationProgress.StartStage("جارٍ ترصيد الحركات اللاحقة", preview.Values.Count)
         ' Sorting by IDNumber makes the rows update in a fixed order.
         For Each v In preview.Values.Values.OrderBy(Function(x) L(x.Row, "IDNumber"))
             progress.Advance()
@@ -51,7 +51,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
                 Execute(con, tx, "UPDATE dbo.TblFatora SET CurrFatoraTotal=@gross,FatoraTotal=@basegross,CurrFatoraAlkhasm=@discount,FatoraAlkhasm=@basediscount,CurrFatoraAlsafy=@net,FatoraAlsafy=@basenet WHERE FatoraID=@invoice AND DocumentType=@sheet", "@gross", h(0), "@basegross", h(1), "@discount", h(2), "@basediscount", h(3), "@net", h(4), "@basenet", h(5), "@invoice", memoInvoice, "@sheet", memoSheet)
             End If
         Next
-        Dim journalProgress = SilaValuationProgress.StartStage("تحديث القيود", preview.Journals.Count)
+        Dim journalProgress = VelratoValuationProgress.StartStage("تحديث القيود", preview.Journals.Count)
         For Each j In preview.Journals
             journalProgress.Advance()
             If Not inPlaceOnly OrElse j.Invoice <> invoice OrElse j.Sheet <> sheet Then
@@ -73,7 +73,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
         ' These are the same movements the first loop updated, with each item listed once in
         ' ascending order.
         Dim changedItems = preview.Values.Values.Where(Function(v) Not inPlaceOnly OrElse preview.InPlaceValueIds.Contains(L(v.Row, "IDNumber"))).Select(Function(v) L(v.Row, "ItemID")).Distinct().OrderBy(Function(id) id).ToList()
-        Dim itemProgress = SilaValuationProgress.StartStage("تحديث تكلفة الأصناف", changedItems.Count)
+        Dim itemProgress = VelratoValuationProgress.StartStage("تحديث تكلفة الأصناف", changedItems.Count)
         For Each itemId In changedItems
             itemProgress.Advance()
             Dim refresh = SilaItemCostService.RefreshItem(con, tx, itemId, costAsLastPurchase)

@@ -12,7 +12,7 @@ Public NotInheritable Class SilaInventoryWorkspaceDataService
 
 
     Public Shared Function CanCurrentUserViewAmounts() As Boolean
-        Return SilaSalesWorkspaceDataService.CanCurrentUserViewAmounts()
+        Return VelratoSalesWorkspaceDataService.CanCurrentUserViewAmounts()
     End Function
     ''' <summary>
     ''' Every branch returns TrendArgument, MetricValue, DocumentCount and DrilldownValue, except
@@ -178,14 +178,14 @@ Public NotInheritable Class SilaInventoryWorkspaceDataService
         Dim roleGroupNo As Long = CLng(OBJ.ToDec(User, Nothing))
         If roleGroupNo <> 0 Then
             sql.Append(" AND ").Append(invoiceAlias).Append(".DocumentType IN (SELECT SheetID FROM TblGroupAndSheet WHERE GroupNo IN (")
-            sql.Append(SilaWorkspaceAuthorizationService.RoleGroupNumbersSql(roleGroupNo)).Append("))")
+            sql.Append(VelratoWorkspaceAuthorizationService.RoleGroupNumbersSql(roleGroupNo)).Append("))")
         End If
         ' Unless all five inventory resources have the All scope, rows are limited to SaveUser
         ' equal to the number read from User above.
         If Not SilaPermissionEvaluator.AllResourcesHaveScope(SilaPermissionDataScope.All, "inventory.opening", "inventory.memo", "inventory.receipt", "inventory.issue", "inventory.count") Then sql.Append(" AND ").Append(invoiceAlias).Append(".SaveUser=").Append(roleGroupNo.ToString(CultureInfo.InvariantCulture))
         Dim treeCostID As Long = Convert.ToInt64(ReadUserSecurityValue("TreeCostID", 0D)) : If treeCostID > 0 Then sql.Append(" AND ISNULL(").Append(invoiceAlias).Append(".TreeCostID,0)=").Append(treeCostID.ToString(CultureInfo.InvariantCulture))
         Dim scopedStoreID As Integer = GetScopedStoreID(context.StoreID) : If scopedStoreID > 0 Then sql.Append(" AND ISNULL(h.StoreID,0)=").Append(scopedStoreID.ToString(CultureInfo.InvariantCulture))
-        sql.Append(SilaBranchScope.DocumentCondition(invoiceAlias + ".BranchID"))
+        sql.Append(VelratoBranchScope.DocumentCondition(invoiceAlias + ".BranchID"))
         Return sql.ToString()
     End Function
     ''' <summary>
@@ -311,12 +311,12 @@ Public NotInheritable Class SilaInventoryWorkspaceDataService
         ' The count uses the same joins and filter as the page query, so TotalRows agrees with the
         ' paged rows.
         Dim countSql As String = "SELECT COUNT(1) AS TotalRows FROM TblFatoraHaraka h JOIN TblFatora f ON f.FatoraID=h.FatoraID AND f.DocumentType=h.DocumentType JOIN TblSheet s ON s.SheetID=h.DocumentType LEFT JOIN TblItem i ON i.ItemID=h.ItemID LEFT JOIN TblStore st ON st.StoreID=h.StoreID WHERE" + filter
-        Dim showProject As Boolean = Await SilaProjectSettings.IsEnabledCachedAsync(cancellationToken)
+        Dim showProject As Boolean = Await VelratoProjectSettings.IsEnabledCachedAsync(cancellationToken)
         ' Orders newest first, with FatoraID and IDNumber as tie-breakers, so row numbers are
         ' stable between page requests. The optional ProjectName column must stay in step with
         ' BuildMovementColumns(showProject).
         Dim pageSql As String = ";WITH InventoryMovement AS ( SELECT f.FatoraID AS RecordID,h.DocumentType AS SheetID,s.DocumentType AS BaseDocumentType, f.DocumentNo,f.DocumentDate,s.SheetName,ISNULL(dt.DocumentTypeName,s.SheetName) AS DocumentTypeName, ISNULL(NULLIF(h.ItemName,N''),ISNULL(i.ItemName,N'')) AS ItemName,ISNULL(st.StoreName,N'') AS StoreName, CAST(ISNULL(h.KmiaShra,0) AS decimal(38,3)) AS IncomingQuantity, CAST(ISNULL(h.KmiaPay,0) AS decimal(38,3)) AS OutgoingQuantity," + If(showProject, " ISNULL((SELECT pr.ProjectName FROM TblProject pr WHERE pr.ProjectID=f.ProjectID),N'') AS ProjectName,", String.Empty) + " ROW_NUMBER() OVER(ORDER BY f.DocumentDate DESC,f.FatoraID DESC,h.IDNumber DESC) AS RowNo FROM TblFatoraHaraka h JOIN TblFatora f ON f.FatoraID=h.FatoraID AND f.DocumentType=h.DocumentType JOIN TblSheet s ON s.SheetID=h.DocumentType LEFT JOIN TblDocumentType dt ON dt.DocumentType=s.DocumentType LEFT JOIN TblItem i ON i.ItemID=h.ItemID LEFT JOIN TblStore st ON st.StoreID=h.StoreID WHERE" + filter + ") SELECT RecordID,SheetID,BaseDocumentType,DocumentNo,DocumentDate,SheetName,DocumentTypeName,ItemName,StoreName,IncomingQuantity,OutgoingQuantity" + If(showProject, ",ProjectName", String.Empty) + " FROM InventoryMovement WHERE RowNo BETWEEN " + startRow.ToString(CultureInfo.InvariantCulture) + " AND " + endRow.ToString(CultureInfo.InvariantCulture) + " ORDER BY RowNo"
-        Dim dataSet = Await SilaReadOnlyDataLoader.ExecuteDataSetAsync(New String() {countSql, pageSql}, QueryParameters(context), 45, cancellationToken)
+        Dim dataSet = Await VelratoReadOnlyDataLoader.ExecuteDataSetAsync(New String() {countSql, pageSql}, QueryParameters(context), 45, cancellationToken)
         Dim countTable = GetTable(dataSet, 0)
         ' A missing count row reads as 0.
         page.TotalRows = Convert.ToInt32(ReadDecimal(If(countTable.Rows.Count = 0, Nothing, countTable.Rows(0)), "TotalRows"))
@@ -340,7 +340,7 @@ Public NotInheritable Class SilaInventoryWorkspaceDataService
         End If
         ' The cache key includes the User group number, the fixed store and the change flag, so
         ' users with different store scopes never share a cached list.
-        Return Await SilaReadOnlyDataLoader.GetCachedDataTableAsync("SilaWorkspace.InventoryStores." + CLng(OBJ.ToDec(User, Nothing)).ToString(CultureInfo.InvariantCulture) + "." + permissionStoreID.ToString(CultureInfo.InvariantCulture) + "." + If(storeChangeAllowed, "1", "0"), sql, 30, cancellationToken)
+        Return Await VelratoReadOnlyDataLoader.GetCachedDataTableAsync("SilaWorkspace.InventoryStores." + CLng(OBJ.ToDec(User, Nothing)).ToString(CultureInfo.InvariantCulture) + "." + permissionStoreID.ToString(CultureInfo.InvariantCulture) + "." + If(storeChangeAllowed, "1", "0"), sql, 30, cancellationToken)
     End Function
 
     Public Shared Async Function LoadSnapshotAsync(ByVal context As SilaInventoryWorkspaceContext, ByVal cancellationToken As CancellationToken) As Task(Of VelratoInventoryWorkspaceSnapshot)

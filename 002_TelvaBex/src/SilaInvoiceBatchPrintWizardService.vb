@@ -359,7 +359,7 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
                                               logContext As SilaAiLogContext) As SilaProcessResult
         If SilaSqlFilterBuilder.GetFilterValue(draft.Plan, "document_type") <> "" Then Return Nothing
 
-        Dim options = SilaSheetResolver.GetInvoiceSheetOptions(If(draft.DocumentKind, ""), If(draft.OriginalText, ""), logContext)
+        Dim options = VelratoSheetResolver.GetInvoiceSheetOptions(If(draft.DocumentKind, ""), If(draft.OriginalText, ""), logContext)
         If options Is Nothing OrElse options.Count = 0 Then
             Return SilaProcessResult.CreateFailure("لم أجد دفاتر فواتير متاحة لهذا الطلب.", "")
         End If
@@ -391,16 +391,16 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
             Dim label = If(selected, "[x] ", "[ ] ") & option1.Label
             Dim callback = CallbackPrefix & "|" & session.SessionId & "|book|" & option1.EntityId.ToString(CultureInfo.InvariantCulture)
             rows.Add(New InlineKeyboardButton() {
-                SilaTelegramInlinePicker.BuildCallbackButton(label, callback, logContext)
+                VelratoTelegramInlinePicker.BuildCallbackButton(label, callback, logContext)
             })
         Next
 
         rows.Add(New InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton("كل الدفاتر", CallbackPrefix & "|" & session.SessionId & "|all|0", logContext),
-            SilaTelegramInlinePicker.BuildCallbackButton("متابعة", CallbackPrefix & "|" & session.SessionId & "|continue|0", logContext)
+            VelratoTelegramInlinePicker.BuildCallbackButton("كل الدفاتر", CallbackPrefix & "|" & session.SessionId & "|all|0", logContext),
+            VelratoTelegramInlinePicker.BuildCallbackButton("متابعة", CallbackPrefix & "|" & session.SessionId & "|continue|0", logContext)
         })
         rows.Add(New InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton("إلغاء", CallbackPrefix & "|" & session.SessionId & "|cancel|0", logContext)
+            VelratoTelegramInlinePicker.BuildCallbackButton("إلغاء", CallbackPrefix & "|" & session.SessionId & "|cancel|0", logContext)
         })
 
         Return SilaProcessResult.CreateNeedUserPick(
@@ -415,26 +415,26 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
         Dim session = SaveDraftSession(chatId, draft, PendingPeriodMode, Nothing)
         Dim rows = New List(Of InlineKeyboardButton()) From {
             New InlineKeyboardButton() {
-                SilaTelegramInlinePicker.BuildCallbackButton("الشهر الحالي", CallbackPrefix & "|" & session.SessionId & "|pcur|0", logContext),
-                SilaTelegramInlinePicker.BuildCallbackButton("الشهر السابق", CallbackPrefix & "|" & session.SessionId & "|pprev|0", logContext)
+                VelratoTelegramInlinePicker.BuildCallbackButton("الشهر الحالي", CallbackPrefix & "|" & session.SessionId & "|pcur|0", logContext),
+                VelratoTelegramInlinePicker.BuildCallbackButton("الشهر السابق", CallbackPrefix & "|" & session.SessionId & "|pprev|0", logContext)
             },
             New InlineKeyboardButton() {
-                SilaTelegramInlinePicker.BuildCallbackButton("من رقم فاتورة إلى رقم فاتورة", CallbackPrefix & "|" & session.SessionId & "|pnum|0", logContext)
+                VelratoTelegramInlinePicker.BuildCallbackButton("من رقم فاتورة إلى رقم فاتورة", CallbackPrefix & "|" & session.SessionId & "|pnum|0", logContext)
             },
             New InlineKeyboardButton() {
-                SilaTelegramInlinePicker.BuildCallbackButton("من تاريخ إلى تاريخ", CallbackPrefix & "|" & session.SessionId & "|pdate|0", logContext),
-                SilaTelegramInlinePicker.BuildCallbackButton("بدون فترة", CallbackPrefix & "|" & session.SessionId & "|pnone|0", logContext)
+                VelratoTelegramInlinePicker.BuildCallbackButton("من تاريخ إلى تاريخ", CallbackPrefix & "|" & session.SessionId & "|pdate|0", logContext),
+                VelratoTelegramInlinePicker.BuildCallbackButton("بدون فترة", CallbackPrefix & "|" & session.SessionId & "|pnone|0", logContext)
             }
         }
 
         If draft IsNot Nothing AndAlso draft.BookOptions IsNot Nothing AndAlso draft.BookOptions.Count > 1 Then
             rows.Add(New InlineKeyboardButton() {
-                SilaTelegramInlinePicker.BuildCallbackButton("تعديل الدفاتر", CallbackPrefix & "|" & session.SessionId & "|editbooks|0", logContext)
+                VelratoTelegramInlinePicker.BuildCallbackButton("تعديل الدفاتر", CallbackPrefix & "|" & session.SessionId & "|editbooks|0", logContext)
             })
         End If
 
         rows.Add(New InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton("إلغاء", CallbackPrefix & "|" & session.SessionId & "|cancel|0", logContext)
+            VelratoTelegramInlinePicker.BuildCallbackButton("إلغاء", CallbackPrefix & "|" & session.SessionId & "|cancel|0", logContext)
         })
 
         Return SilaProcessResult.CreateNeedUserPick(
@@ -463,26 +463,26 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
         Dim editBooks = CallbackPrefix & "|" & session.SessionId & "|editbooks|0"
         Dim rows = New List(Of InlineKeyboardButton()) From {
             New InlineKeyboardButton() {
-                SilaTelegramInlinePicker.BuildCallbackButton(U("0625 0631 0633 0627 0644 0020 0627 0644 0643 0644"), CallbackPrefix & "|" & session.SessionId & "|sendall|0", logContext)
+                VelratoTelegramInlinePicker.BuildCallbackButton(U("0625 0631 0633 0627 0644 0020 0627 0644 0643 0644"), CallbackPrefix & "|" & session.SessionId & "|sendall|0", logContext)
             },
             New InlineKeyboardButton() {
-                SilaTelegramInlinePicker.BuildCallbackButton(U("0625 0631 0633 0627 0644 0020 0623 0648 0644 0020") & limit.ToString(CultureInfo.InvariantCulture), sendLimit, logContext)
+                VelratoTelegramInlinePicker.BuildCallbackButton(U("0625 0631 0633 0627 0644 0020 0623 0648 0644 0020") & limit.ToString(CultureInfo.InvariantCulture), sendLimit, logContext)
             }
         }
 
         If draft IsNot Nothing AndAlso draft.BookOptions IsNot Nothing AndAlso draft.BookOptions.Count > 1 Then
             rows.Add(New InlineKeyboardButton() {
-                SilaTelegramInlinePicker.BuildCallbackButton(U(""), editPeriod, logContext),
-                SilaTelegramInlinePicker.BuildCallbackButton(U(""), editBooks, logContext)
+                VelratoTelegramInlinePicker.BuildCallbackButton(U(""), editPeriod, logContext),
+                VelratoTelegramInlinePicker.BuildCallbackButton(U(""), editBooks, logContext)
             })
         Else
             rows.Add(New InlineKeyboardButton() {
-                SilaTelegramInlinePicker.BuildCallbackButton(U(""), editPeriod, logContext)
+                VelratoTelegramInlinePicker.BuildCallbackButton(U(""), editPeriod, logContext)
             })
         End If
 
         rows.Add(New InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton(U(""), CallbackPrefix & "|" & session.SessionId & "|cancel|0", logContext)
+            VelratoTelegramInlinePicker.BuildCallbackButton(U(""), CallbackPrefix & "|" & session.SessionId & "|cancel|0", logContext)
         })
 
         Return SilaProcessResult.CreateNeedUserPick(
@@ -551,12 +551,12 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
                 label &= option1.Label
                 Dim callback = CallbackPrefix & "|" & sessionId & "|" & pendingType & "|" & option1.EntityId.ToString(CultureInfo.InvariantCulture)
                 buttons.Add(New InlineKeyboardButton() {
-                    SilaTelegramInlinePicker.BuildCallbackButton(label, callback, logContext)
+                    VelratoTelegramInlinePicker.BuildCallbackButton(label, callback, logContext)
                 })
             Next
         End If
         buttons.Add(New InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton("إلغاء", CallbackPrefix & "|" & sessionId & "|cancel|0", logContext)
+            VelratoTelegramInlinePicker.BuildCallbackButton("إلغاء", CallbackPrefix & "|" & sessionId & "|cancel|0", logContext)
         })
         Return New InlineKeyboardMarkup(buttons)
     End Function
@@ -666,7 +666,7 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
     End Function
 
     Private Shared Function ExtractAccountText(text As String) As String
-        Dim normalized = SilaCanonicalTerms.NormalizeDigitsToWestern(SilaCanonicalTerms.NormalizeArabic(If(text, ""))).Trim()
+        Dim normalized = VelratoCanonicalTerms.NormalizeDigitsToWestern(VelratoCanonicalTerms.NormalizeArabic(If(text, ""))).Trim()
         If normalized = "" Then Return ""
 
         Dim accountWord = "(?:الفواتير|فواتير|فوايتر)"
@@ -687,7 +687,7 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
         If plan Is Nothing Then Return False
         If plan.DateRange Is Nothing Then plan.DateRange = New VelratoPlanDateRange()
 
-        Dim normalized = SilaCanonicalTerms.NormalizeDigitsToWestern(If(text, ""))
+        Dim normalized = VelratoCanonicalTerms.NormalizeDigitsToWestern(If(text, ""))
         Dim monthPattern = "(?:شهر|للشهر|الشهر)\s*(\d{1,2})(?:\s*(?:سنة|عام|لعام|لسنة)?\s*((?:19|20)\d{2}))?"
         Dim monthMatch = Regex.Match(normalized, monthPattern, RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
         If monthMatch.Success Then
@@ -726,21 +726,21 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
 
     Private Shared Function ApplySmartPeriodAnswer(plan As SilaQueryPlan, text As String, logContext As SilaAiLogContext) As Boolean
         If plan Is Nothing Then Return False
-        Dim normalized = SilaCanonicalTerms.NormalizeDigitsToWestern(SilaCanonicalTerms.NormalizeArabic(If(text, ""))).Trim()
+        Dim normalized = VelratoCanonicalTerms.NormalizeDigitsToWestern(VelratoCanonicalTerms.NormalizeArabic(If(text, ""))).Trim()
         If normalized = "" Then Return False
 
-        If SilaCanonicalTerms.ContainsAny(normalized, New String() {"بدون فترة", "بدون تاريخ", "كل الفترة", "كل الفتره", "كل الفواتير", "الكل"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalized, New String() {"بدون فترة", "بدون تاريخ", "كل الفترة", "كل الفتره", "كل الفواتير", "الكل"}) Then
             ClearPeriodFilters(plan)
             SetOrAddFilter(plan, "invoice_batch_period_confirmed", "=", "all")
             Return True
         End If
 
-        If SilaCanonicalTerms.ContainsAny(normalized, New String() {"الشهر الحالي", "الشهر الحالى", "هذا الشهر"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalized, New String() {"الشهر الحالي", "الشهر الحالى", "هذا الشهر"}) Then
             ApplyRelativeMonth(plan, 0)
             Return True
         End If
 
-        If SilaCanonicalTerms.ContainsAny(normalized, New String() {"الشهر السابق", "الشهر الماضي", "الشهر الماضى"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalized, New String() {"الشهر السابق", "الشهر الماضي", "الشهر الماضى"}) Then
             ApplyRelativeMonth(plan, -1)
             Return True
         End If
@@ -785,7 +785,7 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
         fromDate = DateTime.MinValue
         toDate = DateTime.MinValue
 
-        Dim normalized = SilaCanonicalTerms.NormalizeDigitsToWestern(If(text, "")).Trim()
+        Dim normalized = VelratoCanonicalTerms.NormalizeDigitsToWestern(If(text, "")).Trim()
         Dim dateToken = "([0-9]{1,4}[\/\-\.][0-9]{1,2}(?:[\/\-\.][0-9]{1,4})?)"
         Dim match = Regex.Match(normalized, "من\s+" & dateToken & "\s+(?:إلى|الى|الي|حتى|لغاية)\s+" & dateToken, RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
         If Not match.Success Then Return False
@@ -800,7 +800,7 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
 
     Private Shared Function ApplyInvoiceNumberRange(plan As SilaQueryPlan, text As String, Optional logContext As SilaAiLogContext = Nothing) As Boolean
         If plan Is Nothing Then Return False
-        Dim normalized = SilaCanonicalTerms.NormalizeDigitsToWestern(SilaCanonicalTerms.NormalizeArabic(If(text, ""))).Trim()
+        Dim normalized = VelratoCanonicalTerms.NormalizeDigitsToWestern(VelratoCanonicalTerms.NormalizeArabic(If(text, ""))).Trim()
         Dim pattern = "(?:^|\s)(?:من\s+)?(?:فاتورة|الفاتورة|رقم|رقم\s+فاتورة)?\s*(\d+)\s*(?:إلى|الى|الي|لغاية|حتى|\-)\s*(?:فاتورة|الفاتورة|رقم|رقم\s+فاتورة)?\s*(\d+)(?:\s|$)"
         Dim match = Regex.Match(normalized, pattern, RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
         If Not match.Success Then Return False
@@ -815,7 +815,7 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
 
     Private Shared Sub ApplyDocumentTypeFromText(plan As SilaQueryPlan, text As String)
         If plan Is Nothing OrElse HasFilter(plan, "document_type") Then Return
-        Dim normalized = SilaCanonicalTerms.NormalizeDigitsToWestern(SilaCanonicalTerms.NormalizeArabic(If(text, ""))).Trim()
+        Dim normalized = VelratoCanonicalTerms.NormalizeDigitsToWestern(VelratoCanonicalTerms.NormalizeArabic(If(text, ""))).Trim()
         Dim match = Regex.Match(normalized, "(?:دفتر|نوع\s+الدفتر)\s+رقم\s*(\d+)", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
         If match.Success Then SetOrAddFilter(plan, "document_type", "=", match.Groups(1).Value)
     End Sub
@@ -872,18 +872,18 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
     End Function
 
     Private Shared Function IsLimitConfirmationText(text As String) As Boolean
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(If(text, "")).Trim()
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).Trim()
         If normalized = "" Then Return False
-        If SilaCanonicalTerms.ContainsAny(normalized, New String() {"20", U("0623 0648 0644"), U("0627 0648 0644"), U(""), U("0623 0631 0633 0644"), U("0627 0631 0633 0644"), U("0627 0637 0628 0639")}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalized, New String() {"20", U("0623 0648 0644"), U("0627 0648 0644"), U(""), U("0623 0631 0633 0644"), U("0627 0631 0633 0644"), U("0627 0637 0628 0639")}) Then
             Return True
         End If
-        Return SilaCanonicalTerms.ContainsAny(normalized, New String() {"ارسل", "أرسل", "ارسال", "إرسال", "ابعث", "اطبع", "نعم", "موافق", "تمام"})
+        Return VelratoCanonicalTerms.ContainsAny(normalized, New String() {"ارسل", "أرسل", "ارسال", "إرسال", "ابعث", "اطبع", "نعم", "موافق", "تمام"})
     End Function
 
     Private Shared Function IsSendAllConfirmationText(text As String) As Boolean
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(If(text, "")).Trim()
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).Trim()
         If normalized = "" Then Return False
-        Return SilaCanonicalTerms.ContainsAny(normalized, New String() {
+        Return VelratoCanonicalTerms.ContainsAny(normalized, New String() {
                                              U("0627 0644 0643 0644"),
                                              U("0643 0644 0647 0627"),
                                              U(""),
@@ -905,7 +905,7 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
 
     Private Shared Function ExtractMatchedCountFromLimitMessage(result As SilaProcessResult) As Integer
         Dim message = If(result Is Nothing, "", If(result.MessageText, ""))
-        Dim match = Regex.Match(SilaCanonicalTerms.NormalizeDigitsToWestern(message).Trim(), "\d+", RegexOptions.CultureInvariant)
+        Dim match = Regex.Match(VelratoCanonicalTerms.NormalizeDigitsToWestern(message).Trim(), "\d+", RegexOptions.CultureInvariant)
         If match.Success Then Return SafeInt(match.Value)
         Return SilaReportOutputPolicy.InvoiceDetailBatchLimit + 1
     End Function

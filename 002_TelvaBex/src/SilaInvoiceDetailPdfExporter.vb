@@ -20,12 +20,12 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
             Return Nothing
         End If
 
-        Dim capturedScope As SilaCapturedReportReadScope
+        Dim capturedScope As VelratoCapturedReportReadScope
         Dim numberFormats As VelratoNumberFormat.Snapshot
         Try
             ' The connection and number formats are captured on the calling thread before the
             ' worker starts. If capture fails, nothing is exported and Nothing is returned.
-            capturedScope = SilaCapturedReportReadScope.CaptureSource(SilaSqlExecutor.GetConnectionString())
+            capturedScope = VelratoCapturedReportReadScope.CaptureSource(SilaSqlExecutor.GetConnectionString())
             numberFormats = capturedScope.Formats
         Catch
             Return Nothing
@@ -994,7 +994,7 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
     End Function
 
     Private Shared Function SafeSystemCurrencyId() As Integer
-        If SilaCapturedReportReadScope.Current IsNot Nothing Then Return SilaCapturedReportReadScope.Current.SystemCurrencyID
+        If VelratoCapturedReportReadScope.Current IsNot Nothing Then Return VelratoCapturedReportReadScope.Current.SystemCurrencyID
         Try
             Return Convert.ToInt32(TelvaBexModule.SysCurrID, CultureInfo.InvariantCulture)
         Catch
@@ -1003,7 +1003,7 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
     End Function
 
     Private Shared Function SafeSystemCurrencyName() As String
-        If SilaCapturedReportReadScope.Current IsNot Nothing Then Return SilaCapturedReportReadScope.Current.SystemCurrencyName
+        If VelratoCapturedReportReadScope.Current IsNot Nothing Then Return VelratoCapturedReportReadScope.Current.SystemCurrencyName
         Try
             Return Convert.ToString(TelvaBexModule.SysCurrName, CultureInfo.InvariantCulture).Trim()
         Catch

@@ -137,12 +137,12 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
             ' shares one root. Otherwise the source becomes the root.
             Dim rootId = If(parentRevision.Rows.Count = 1, CLng(parentRevision.Rows(0)("RootFatoraID")), invoice)
             Dim rootSheet = If(parentRevision.Rows.Count = 1, CLng(parentRevision.Rows(0)("RootDocumentType")), sheet)
-            Dim logicalOrder = SilaInventoryValuationOrder.BuildMovementKeySql(con, tx, "f", "h")
+            Dim logicalOrder = VelratoInventoryValuationOrder.BuildMovementKeySql(con, tx, "f", "h")
             ' The first source movement in valuation order. It is stored on the revision and on
             ' every revision row, and must be positive.
             Dim orderStartId = Convert.ToInt64(Scalar(con, tx, "SELECT TOP(1) " & logicalOrder &
                 " FROM dbo.TblFatora f WITH(HOLDLOCK) JOIN dbo.TblFatoraHaraka h WITH(HOLDLOCK) ON h.FatoraID=f.FatoraID AND h.DocumentType=f.DocumentType" &
-                " WHERE f.FatoraID=@id AND f.DocumentType=@sheet ORDER BY " & SilaInventoryValuationOrder.BuildSql(con, tx, "f", "h"), "@id", invoice, "@sheet", sheet))
+                " WHERE f.FatoraID=@id AND f.DocumentType=@sheet ORDER BY " & VelratoInventoryValuationOrder.BuildSql(con, tx, "f", "h"), "@id", invoice, "@sheet", sheet))
             If orderStartId <= 0 Then Throw New InvalidOperationException("ترتيب المصدر الأصلي غير مثبت.")
             Dim sourceSheet = Query(con, tx, "SELECT * FROM dbo.TblSheet WITH(HOLDLOCK) WHERE SheetID=@sheet AND DocumentType=14", "@sheet", sheet)
             If sourceSheet.Rows.Count <> 1 OrElse Number(sourceSheet.Rows(0), "Del") = 1D OrElse Number(sourceSheet.Rows(0), "StopFatoraHaraka") = 1D Then Throw New InvalidOperationException("دفتر مراجعة التصنيع غير متاح.")

@@ -122,8 +122,8 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
 
         If batch Then
             If request.DocumentWait = 0 OrElse request.ExpectedDocumentWait = 0 Then
-                If request.DocumentWait = 0 Then SilaManufacturingDemandService.ValidateReservedSources(connection, transaction, request.FatoraID, request.SheetID, False)
-                SilaInventoryValuationReplayService.Apply(connection, transaction, request.FatoraID, request.SheetID, request.DocumentWait = 0, request.CostAsLastPurchase, SilaWorkspaceAuthorizationService.CurrentUserNumber(), SilaInventoryValuationReplayService.TokenAllowsLockedRewrite(request.RevaluationPreviewToken))
+                If request.DocumentWait = 0 Then VelratoManufacturingDemandService.ValidateReservedSources(connection, transaction, request.FatoraID, request.SheetID, False)
+                SilaInventoryValuationReplayService.Apply(connection, transaction, request.FatoraID, request.SheetID, request.DocumentWait = 0, request.CostAsLastPurchase, VelratoWorkspaceAuthorizationService.CurrentUserNumber(), SilaInventoryValuationReplayService.TokenAllowsLockedRewrite(request.RevaluationPreviewToken))
                 If request.DocumentWait = 0 Then
                     Dim batchDocument = SilaManufacturingBatchService.Load(connection, transaction, request.FatoraID, request.SheetID, True)
                     result.ManufacturingOutputs = batchDocument.Outputs

@@ -59,7 +59,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         Catch ex As Exception
             ' Every failure, including the checks above, reaches the caller as one exception type
             ' that carries the request and revision.
-            Throw New SilaManufacturingEffectiveKnownResultException(request, revision, ex)
+            Throw New VelratoManufacturingEffectiveKnownResultException(request, revision, ex)
         End Try
     End Function
 

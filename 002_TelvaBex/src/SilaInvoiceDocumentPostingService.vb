@@ -82,7 +82,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         Try
             ' Notification runs after the transaction has closed. Its exceptions are discarded so
             ' the saved result is still returned, and a negative user number is passed as 0.
-            SilaBackdatedCostReplay.NotifySaved(connectionString, request.FatoraID, request.SheetID, Math.Max(0L, SilaWorkspaceAuthorizationService.CurrentUserNumber()))
+            SilaBackdatedCostReplay.NotifySaved(connectionString, request.FatoraID, request.SheetID, Math.Max(0L, VelratoWorkspaceAuthorizationService.CurrentUserNumber()))
         Catch
         End Try
         Return result
@@ -173,8 +173,8 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
                             ' If the document stays at 0, valuation is reapplied and the result is
                             ' built from the updated rows.
                             If request.ExpectedDocumentWait = 0 AndAlso request.DocumentWait = 0 Then
-                                SilaManufacturingDemandService.ValidateReservedSources(connection, tx, request.FatoraID, request.SheetID, False)
-                                SilaInventoryValuationReplayService.Apply(connection, tx, request.FatoraID, request.SheetID, True, request.CostAsLastPurchase, SilaWorkspaceAuthorizationService.CurrentUserNumber(), SilaInventoryValuationReplayService.TokenAllowsLockedRewrite(request.RevaluationPreviewToken))
+                                VelratoManufacturingDemandService.ValidateReservedSources(connection, tx, request.FatoraID, request.SheetID, False)
+                                SilaInventoryValuationReplayService.Apply(connection, tx, request.FatoraID, request.SheetID, True, request.CostAsLastPurchase, VelratoWorkspaceAuthorizationService.CurrentUserNumber(), SilaInventoryValuationReplayService.TokenAllowsLockedRewrite(request.RevaluationPreviewToken))
                                 ' The header is re-read after Apply so the returned totals come
                                 ' from the current row, not the one read earlier.
                                 header = Query(connection, tx, "SELECT * FROM dbo.TblFatora WHERE FatoraID=@invoice AND DocumentType=@sheet", New Object() {"@invoice", request.FatoraID, "@sheet", request.SheetID}).Rows(0)
@@ -227,7 +227,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
                         End If
                         ' The unknown-outcome exceptions carry the request and operation revision
                         ' so the caller can recover the result.
-                        If effectiveCommitUnknown Then Throw New SilaManufacturingEffectiveCommitUnknownException(request, operationRevision, ex)
+                        If effectiveCommitUnknown Then Throw New VelratoManufacturingEffectiveCommitUnknownException(request, operationRevision, ex)
                         If reviewCommitUnknown Then Throw New SilaManufacturingReviewCommitUnknownException(ex)
                         Throw
                     Finally

@@ -164,7 +164,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         End If
 
         If ShouldUseAiItemExtractionFirst(extracted) Then
-            Dim aiItems As List(Of VelratoInvoiceExtractedItemLine) = SilaInvoiceItemInputExtractor.TryExtractItemsWithAi(extracted.ExtractedText, logContext)
+            Dim aiItems As List(Of VelratoInvoiceExtractedItemLine) = VelratoInvoiceItemInputExtractor.TryExtractItemsWithAi(extracted.ExtractedText, logContext)
             If aiItems IsNot Nothing AndAlso aiItems.Count > 0 Then
                 ApplyStructuredItems(draft, aiItems, logContext)
                 Return
@@ -603,7 +603,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         End If
 
         Dim outQuantity As Decimal = 0D
-        If SilaCanonicalTerms.TryExtractLeadingNumber(rawValue, outQuantity) Then
+        If VelratoCanonicalTerms.TryExtractLeadingNumber(rawValue, outQuantity) Then
             quantity = outQuantity
             Return True
         End If

@@ -88,10 +88,10 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Return value.ToString("N3", Globalization.CultureInfo.InvariantCulture)
     End Function
     Private Shared Function NormalizeForMatch(ByVal value As String) As String
-        Return SilaCanonicalTerms.NormalizeDigitsToWestern(SilaCanonicalTerms.NormalizeArabic(If(value, ""))).Trim.ToLowerInvariant
+        Return VelratoCanonicalTerms.NormalizeDigitsToWestern(VelratoCanonicalTerms.NormalizeArabic(If(value, ""))).Trim.ToLowerInvariant
     End Function
     Private Shared Function NormalizeDigits(ByVal value As String) As String
-        Return SilaCanonicalTerms.NormalizeDigitsToWestern(If(value, ""))
+        Return VelratoCanonicalTerms.NormalizeDigitsToWestern(If(value, ""))
     End Function
     Private Shared Function IsDefaultCurrencyAlias(ByVal value As String) As Boolean
         Dim normalized As String = NormalizeForMatch(value)

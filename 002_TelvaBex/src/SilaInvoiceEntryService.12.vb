@@ -269,7 +269,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         ' A null or empty list inserts nothing. Each serial becomes one row, with the purchase or
         ' sale quantity flag set to 1 by document kind.
         If line.Serials Is Nothing OrElse line.Serials.Count = 0 Then Exit Sub
-        Dim shra = If(SilaSerialNumberEntry.IsShraDocument(draft.MainFormType), 1D, 0D), pay = If(SilaSerialNumberEntry.IsPayDocument(draft.MainFormType), 1D, 0D)
+        Dim shra = If(VelratoSerialNumberEntry.IsShraDocument(draft.MainFormType), 1D, 0D), pay = If(VelratoSerialNumberEntry.IsPayDocument(draft.MainFormType), 1D, 0D)
         For Each serial In line.Serials
             InsertRow(c, tx, "TblSerialNumber", New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
                 {"ItemIDNumber", idNumber}, {"SerialItemID", line.ItemId}, {"DocumentType", result.DocumentType},

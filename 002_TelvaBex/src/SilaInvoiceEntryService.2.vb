@@ -15,9 +15,9 @@ Partial Public Module SilaInvoiceEntryService
         Dim editData As String = "ice|" & sessionId
         Dim cancelData As String = "icx|" & sessionId
         Dim rows As List(Of InlineKeyboardButton()) = New List(Of InlineKeyboardButton()) From {
-            New InlineKeyboardButton() {SilaTelegramInlinePicker.BuildCallbackButton("تأكيد إنشاء الصنف", confirmData, logContext)},
-            New InlineKeyboardButton() {SilaTelegramInlinePicker.BuildCallbackButton("تعديل البيانات", editData, logContext)},
-            New InlineKeyboardButton() {SilaTelegramInlinePicker.BuildCallbackButton("إلغاء إنشاء الصنف", cancelData, logContext)}
+            New InlineKeyboardButton() {VelratoTelegramInlinePicker.BuildCallbackButton("تأكيد إنشاء الصنف", confirmData, logContext)},
+            New InlineKeyboardButton() {VelratoTelegramInlinePicker.BuildCallbackButton("تعديل البيانات", editData, logContext)},
+            New InlineKeyboardButton() {VelratoTelegramInlinePicker.BuildCallbackButton("إلغاء إنشاء الصنف", cancelData, logContext)}
         }
         Return New InlineKeyboardMarkup(rows)
     End Function
@@ -296,14 +296,14 @@ Partial Public Module SilaInvoiceEntryService
                 ' the text extractor succeeded but produced no lines, and plain text parsing is
                 ' used when the extractor failed.
                 draft.Items.Clear()
-                Dim extraction As VelratoInvoiceItemInputExtractionResult = SilaInvoiceItemInputExtractor.Extract(New VelratoInvoiceItemInputPayload() With {
+                Dim extraction As VelratoInvoiceItemInputExtractionResult = VelratoInvoiceItemInputExtractor.Extract(New VelratoInvoiceItemInputPayload() With {
                     .SourceType = "text",
                     .Text = userText
                 }, logContext)
                 If extraction IsNot Nothing AndAlso extraction.Success Then
                     ApplyExtractedItems(draft, extraction, logContext)
                     If draft.Items.Count = 0 Then
-                        Dim aiItems As List(Of VelratoInvoiceExtractedItemLine) = SilaInvoiceItemInputExtractor.TryExtractItemsWithAi(extraction.ExtractedText, logContext)
+                        Dim aiItems As List(Of VelratoInvoiceExtractedItemLine) = VelratoInvoiceItemInputExtractor.TryExtractItemsWithAi(extraction.ExtractedText, logContext)
                         If aiItems IsNot Nothing AndAlso aiItems.Count > 0 Then ApplyStructuredItems(draft, aiItems, logContext)
                     End If
                 Else
@@ -331,7 +331,7 @@ Partial Public Module SilaInvoiceEntryService
                     draft.MissingField = PendingStore
                     Dim storeOptionsAfterItems As List(Of VelratoSuggestionOption) = If(pending.Options, LoadStoreOptions(logContext))
                     Dim storeSessionAfterItems As SilaPendingPlanSession = SaveDraftSession(chatId, draft, PendingStore, storeOptionsAfterItems)
-                    Dim storeKeyboardAfterItems As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = SilaTelegramInlinePicker.BuildPicker(storeSessionAfterItems.SessionId, PendingStore, storeOptionsAfterItems, logContext)
+                    Dim storeKeyboardAfterItems As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = VelratoTelegramInlinePicker.BuildPicker(storeSessionAfterItems.SessionId, PendingStore, storeOptionsAfterItems, logContext)
                     result = SilaProcessResult.CreateNeedUserPick("اختر مخزن الفاتورة:", storeKeyboardAfterItems, storeSessionAfterItems)
                     Return True
                 End If
@@ -518,7 +518,7 @@ Partial Public Module SilaInvoiceEntryService
             Dim sheetOptions As List(Of VelratoSuggestionOption) = BuildSheetOptions(generalSheets)
             draft.MissingField = PendingSheet
             Dim sheetSession As SilaPendingPlanSession = SaveDraftSession(chatId, draft, PendingSheet, sheetOptions)
-            Dim sheetKeyboard As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = SilaTelegramInlinePicker.BuildPicker(sheetSession.SessionId, PendingSheet, sheetOptions, logContext)
+            Dim sheetKeyboard As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = VelratoTelegramInlinePicker.BuildPicker(sheetSession.SessionId, PendingSheet, sheetOptions, logContext)
             Return SilaProcessResult.CreateNeedUserPick("اختر دفتر الفاتورة:", sheetKeyboard, sheetSession)
         End If
 
@@ -543,7 +543,7 @@ Partial Public Module SilaInvoiceEntryService
         Dim options As List(Of VelratoSuggestionOption) = BuildSheetOptions(sheets)
         draft.MissingField = PendingSheet
         Dim session As SilaPendingPlanSession = SaveDraftSession(chatId, draft, PendingSheet, options)
-        Dim keyboard As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = SilaTelegramInlinePicker.BuildPicker(session.SessionId, PendingSheet, options, logContext)
+        Dim keyboard As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = VelratoTelegramInlinePicker.BuildPicker(session.SessionId, PendingSheet, options, logContext)
         Return SilaProcessResult.CreateNeedUserPick("اختر دفتر الفاتورة:", keyboard, session)
     End Function
 

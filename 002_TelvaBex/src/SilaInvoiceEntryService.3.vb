@@ -96,7 +96,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Dim s As SilaPendingPlanSession = SaveApprovalSession(chatId, draft, PendingApprovalSheet, options)
 
         Dim keyboard As InlineKeyboardMarkup =
-            SilaTelegramInlinePicker.BuildPicker(s.SessionId, PendingApprovalSheet, options, logContext)
+            VelratoTelegramInlinePicker.BuildPicker(s.SessionId, PendingApprovalSheet, options, logContext)
 
         Return SilaProcessResult.CreateNeedUserPick("اختر دفتر الفاتورة للاعتماد:", keyboard, s)
     End Function
@@ -153,7 +153,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Dim session As SilaPendingPlanSession = SaveDraftSession(chatId, draft, PendingAccount, options)
 
         Dim keyboard As InlineKeyboardMarkup =
-            SilaTelegramInlinePicker.BuildPicker(session.SessionId, PendingAccount, options, logContext)
+            VelratoTelegramInlinePicker.BuildPicker(session.SessionId, PendingAccount, options, logContext)
 
         Return SilaProcessResult.CreateNeedUserPick("اختر الحساب:", keyboard, session)
 

@@ -64,7 +64,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
             ' field the pick answers.
             draft.MissingField = PendingCurrency
             Dim currencyPendingSession As SilaPendingPlanSession = SaveDraftSession(chatId, draft, PendingCurrency, currencyOptions)
-            Dim currencyMarkup As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = SilaTelegramInlinePicker.BuildPicker(currencyPendingSession.SessionId, PendingCurrency, currencyOptions, logContext)
+            Dim currencyMarkup As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = VelratoTelegramInlinePicker.BuildPicker(currencyPendingSession.SessionId, PendingCurrency, currencyOptions, logContext)
             Return SilaProcessResult.CreateNeedUserPick("اختر العملة:", currencyMarkup, currencyPendingSession)
         End If
 
@@ -101,7 +101,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
                 Dim storeOptions As List(Of VelratoSuggestionOption) = ConvertOptions(resolution.Suggestions, PendingStore)
                 draft.MissingField = PendingStore
                 Dim storePendingSession As SilaPendingPlanSession = SaveDraftSession(chatId, draft, PendingStore, storeOptions)
-                Dim storeMarkup As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = SilaTelegramInlinePicker.BuildPicker(storePendingSession.SessionId, PendingStore, storeOptions, logContext)
+                Dim storeMarkup As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = VelratoTelegramInlinePicker.BuildPicker(storePendingSession.SessionId, PendingStore, storeOptions, logContext)
                 Return SilaProcessResult.CreateNeedUserPick("اختر مخزن الفاتورة:", storeMarkup, storePendingSession)
             End If
         End If
@@ -126,7 +126,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
 
         draft.MissingField = PendingStore
         Dim pendingSession As SilaPendingPlanSession = SaveDraftSession(chatId, draft, PendingStore, stores)
-        Dim markup As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = SilaTelegramInlinePicker.BuildPicker(pendingSession.SessionId, PendingStore, stores, logContext)
+        Dim markup As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = VelratoTelegramInlinePicker.BuildPicker(pendingSession.SessionId, PendingStore, stores, logContext)
         Return SilaProcessResult.CreateNeedUserPick("اختر مخزن الفاتورة:", markup, pendingSession)
     End Function
 
@@ -142,7 +142,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
             Return Nothing
         End If
 
-        Dim resolution As SilaEntityResolutionResult = SilaCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = draft.CostCenterText}, logContext)
+        Dim resolution As SilaEntityResolutionResult = VelratoCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = draft.CostCenterText}, logContext)
         If resolution IsNot Nothing AndAlso resolution.ResolvedEntity IsNot Nothing AndAlso resolution.ResolvedEntity.Id.HasValue Then
             draft.CostCenterId = resolution.ResolvedEntity.Id.Value
             draft.CostCenterName = If(resolution.ResolvedEntity.Name, "")
@@ -154,7 +154,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
             Dim options As List(Of VelratoSuggestionOption) = ConvertOptions(resolution.Suggestions, PendingCostCenter)
             draft.MissingField = PendingCostCenter
             Dim ccS As SilaPendingPlanSession = SaveDraftSession(chatId, draft, PendingCostCenter, options)
-            Dim ccM As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = SilaTelegramInlinePicker.BuildPicker(ccS.SessionId, PendingCostCenter, options, logContext)
+            Dim ccM As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = VelratoTelegramInlinePicker.BuildPicker(ccS.SessionId, PendingCostCenter, options, logContext)
             Return SilaProcessResult.CreateNeedUserPick("اختر مركز التكلفة:", ccM, ccS)
         End If
 

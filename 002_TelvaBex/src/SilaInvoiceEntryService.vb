@@ -210,7 +210,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
                 draft.StoreName = If(store.Name, "")
 
             Case PendingCostCenter
-                Dim center = SilaCostCenterResolver.LookupById(entityId, logContext)
+                Dim center = VelratoCostCenterResolver.LookupById(entityId, logContext)
                 If center Is Nothing OrElse Not center.Id.HasValue Then Return SilaProcessResult.CreateFailure("مركز التكلفة المختار غير صالح.", "")
                 draft.CostCenterId = center.Id.Value
                 draft.CostCenterName = If(center.Name, "")

@@ -208,7 +208,7 @@ Public Class SilaInvoiceExpenseGridUi
                 ' This restores them after a saved layout shrinks them.
                 If column IsNot Nothing AndAlso column.MinWidth < entry.Value Then column.MinWidth = entry.Value
             Next
-            SilaGridFillWidthHelper.Apply(_view, _view.Columns("Note"), True)
+            VelratoGridFillWidthHelper.Apply(_view, _view.Columns("Note"), True)
         Finally
             _fitting = False
         End Try
@@ -642,7 +642,7 @@ Public Class SilaInvoiceExpenseGridUi
             If dialog.TreeID <= 0 Then Return
             line.TreeID = dialog.TreeID
             line.TreeName = dialog.TreeName
-            Dim parent = SilaReadOnlyDataLoader.ExecuteDataTableWithConnection("SELECT ISNULL(parent.TreeName,N'') AS TreeParentName FROM dbo.TblTree child LEFT JOIN dbo.TblTree parent ON parent.TreeID=child.TreeParentID WHERE child.TreeID=" & CStr(dialog.TreeID), 30, _connectionString, Nothing)
+            Dim parent = VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection("SELECT ISNULL(parent.TreeName,N'') AS TreeParentName FROM dbo.TblTree child LEFT JOIN dbo.TblTree parent ON parent.TreeID=child.TreeParentID WHERE child.TreeID=" & CStr(dialog.TreeID), 30, _connectionString, Nothing)
             ' An account with no parent, or a row not found, gets an empty parent name.
             line.TreeParentName = If(parent.Rows.Count = 0, "", Convert.ToString(parent.Rows(0)("TreeParentName")))
             ' The account's own currency is preferred, then the system currency. If neither is
@@ -677,7 +677,7 @@ Public Class SilaInvoiceExpenseGridUi
     End Sub
 
     Private Sub SetCurrency(line As VelratoInvoiceExpenseLine, currencyId As Long)
-        Dim table = SilaReadOnlyDataLoader.ExecuteDataTableWithConnection("SELECT CurrName,CurrSarf FROM dbo.TblCurrency WHERE ISNULL(Del,0)<>1 AND CurrID=" & CStr(currencyId), 30, _connectionString, Nothing)
+        Dim table = VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection("SELECT CurrName,CurrSarf FROM dbo.TblCurrency WHERE ISNULL(Del,0)<>1 AND CurrID=" & CStr(currencyId), 30, _connectionString, Nothing)
         If table.Rows.Count <> 1 Then Throw New InvalidOperationException("العملة المختارة غير موجودة.")
         Dim rate = If(table.Rows(0).IsNull("CurrSarf"), 0D, Convert.ToDecimal(table.Rows(0)("CurrSarf")))
         ' The system currency always gets rate 1, whatever rate is stored for it.

@@ -137,7 +137,7 @@ Friend NotInheritable Class SilaInvoiceLineOrderService
                 Using transaction = connection.BeginTransaction(IsolationLevel.Serializable)
                     SilaInvoiceDocumentPostingService.AssertInvoiceMutationAllowed(
                         connection, transaction, invoice, sheet, True)
-                    If Not SilaDocumentLineOrder.IsReady(connection, transaction, True) Then
+                    If Not VelratoDocumentLineOrder.IsReady(connection, transaction, True) Then
                         failure.ErrorCode = "LINE_ORDER_SCHEMA_REQUIRED"
                         Return failure
                     End If
@@ -211,7 +211,7 @@ Friend NotInheritable Class SilaInvoiceLineOrderService
                     Using batchWriter = If(formType = 14 AndAlso
                             SilaManufacturingBatchService.SchemaAvailable(connection, transaction),
                         SilaManufacturingBatchService.EnterBatchWriter(connection, transaction), Nothing)
-                        SilaDocumentLineOrder.ApplyWithin(
+                        VelratoDocumentLineOrder.ApplyWithin(
                             connection, transaction, True, sheet, invoice, orderedIds)
                     End Using
                     ' The mutation check is repeated on the post-write state, within the same
@@ -260,7 +260,7 @@ Friend NotInheritable Class SilaInvoiceLineOrderService
                 End Using
             End Using
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "SilaInvoiceLineOrderService.Save", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "SilaInvoiceLineOrderService.Save", "", Nothing)
             failure.ErrorCode = If(committed, "COMMIT_OUTCOME_UNKNOWN", "LINE_ORDER_FAILED")
             failure.RequiresReload = committed
             Return failure

@@ -337,19 +337,19 @@ Public NotInheritable Class SilaInvoiceLinesImportProfile
         If pastedRows.Count = 0 Then Return
 
         ' One query covers the serials of all rows instead of one query per row.
-        Dim existingInInvoice = SilaSerialNumberEntry.ExistingInInvoice(connection, Nothing, _
+        Dim existingInInvoice = VelratoSerialNumberEntry.ExistingInInvoice(connection, Nothing, _
             _settings.SheetID, _settings.FatoraID, _
-            pastedRows.SelectMany(Function(r) SilaImportValueParser.SplitMultiValues(r.GetText("SerialNumbers"))).ToList())
+            pastedRows.SelectMany(Function(r) VelratoImportValueParser.SplitMultiValues(r.GetText("SerialNumbers"))).ToList())
         ' Comparison ignores case, so "ab1" and "AB1" count as the same serial. The set is shared
         ' by all rows, so a number repeated in one cell is reported against that same row.
         Dim pastedSeen = New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
 
         For Each row In pastedRows
-            Dim numbers = SilaImportValueParser.SplitMultiValues(row.GetText("SerialNumbers"))
+            Dim numbers = VelratoImportValueParser.SplitMultiValues(row.GetText("SerialNumbers"))
 
             ' Depends only on FormType, so on such documents every row with serials gets this
             ' error.
-            If Not SilaSerialNumberEntry.HasSide(_settings.FormType) Then
+            If Not VelratoSerialNumberEntry.HasSide(_settings.FormType) Then
                 row.AddError("SerialNumbers", "هذا المستند لا يحفظ أرقامًا تسلسلية.")
                 Continue For
             End If
@@ -421,9 +421,9 @@ Public NotInheritable Class SilaInvoiceLinesImportProfile
             Next
 
             ' في مستندات الدفع لصنف موجود: تنبيه بالأرقام التي لا رصيد لها.
-            If Not newItemCard AndAlso SilaSerialNumberEntry.IsPayDocument(_settings.FormType) _
+            If Not newItemCard AndAlso VelratoSerialNumberEntry.IsPayDocument(_settings.FormType) _
                 AndAlso Not row.HasErrors Then
-                Dim balances = SilaSerialNumberEntry.Balances(connection, row.GetResolvedId("ItemID"), numbers)
+                Dim balances = VelratoSerialNumberEntry.Balances(connection, row.GetResolvedId("ItemID"), numbers)
                 ' A serial missing from the result or with a balance of 0 or less counts as having
                 ' no balance. The message lists at most five of them, then an ellipsis.
                 Dim noBalance = numbers.Where(Function(s) Not (balances.TryGetValue(s, Nothing) AndAlso balances(s) > 0D)).ToList()
@@ -626,7 +626,7 @@ Public NotInheritable Class SilaInvoiceLinesImportProfile
                     .Quantity = row.GetDecimal("Kmia", 0D),
                     .UnitPrice = If(row.HasValue("Sar"), row.GetDecimal("Sar", 0D), CType(Nothing, Decimal?)),
                     .ExpiryDate = row.GetDate("SlahiaDate"),
-                    .SerialNumbers = SilaImportValueParser.SplitMultiValues(row.GetText("SerialNumbers"))})
+                    .SerialNumbers = VelratoImportValueParser.SplitMultiValues(row.GetText("SerialNumbers"))})
             End If
         Next
 

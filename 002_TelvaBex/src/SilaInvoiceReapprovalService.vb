@@ -37,12 +37,12 @@ Public NotInheritable Class SilaInvoiceReapprovalService
     ''' phrase list spells each form with and without hamza.
     ''' </summary>
     Public Shared Function LooksLikeInvoiceReapprovalRequest(text As String) As Boolean
-        Dim normalized As String = SilaCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
+        Dim normalized As String = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
         If normalized = "" Then Return False
 
-        Dim hasInvoice As Boolean = SilaCanonicalTerms.ContainsAny(normalized, New String() {"فاتورة", "فواتير"})
-        Dim hasSalesSheet As Boolean = SilaCanonicalTerms.ContainsAny(normalized, New String() {"مبيعات", "بيع", "المبيعات"})
-        Dim hasReapprovalPhrase As Boolean = SilaCanonicalTerms.ContainsAny(normalized,
+        Dim hasInvoice As Boolean = VelratoCanonicalTerms.ContainsAny(normalized, New String() {"فاتورة", "فواتير"})
+        Dim hasSalesSheet As Boolean = VelratoCanonicalTerms.ContainsAny(normalized, New String() {"مبيعات", "بيع", "المبيعات"})
+        Dim hasReapprovalPhrase As Boolean = VelratoCanonicalTerms.ContainsAny(normalized,
                 New String() {"اعد اعتماد", "أعد اعتماد", "اعادة اعتماد", "إعادة اعتماد",
                               "اعد ترحيل", "أعد ترحيل", "اعادة ترحيل", "إعادة ترحيل",
                               "اعد ترصيد", "أعد ترصيد", "اعادة ترصيد", "إعادة ترصيد",
@@ -424,8 +424,8 @@ Public NotInheritable Class SilaInvoiceReapprovalService
     Private Shared Sub ParseScope(draft As SilaInvoiceReapprovalDraft,
                                   userText As String,
                                   logContext As SilaAiLogContext)
-        Dim raw As String = SilaCanonicalTerms.NormalizeDigitsToWestern(If(userText, ""))
-        Dim normalized As String = SilaCanonicalTerms.NormalizeArabic(raw).ToLowerInvariant()
+        Dim raw As String = VelratoCanonicalTerms.NormalizeDigitsToWestern(If(userText, ""))
+        Dim normalized As String = VelratoCanonicalTerms.NormalizeArabic(raw).ToLowerInvariant()
         draft.UseDocumentNo = Regex.IsMatch(raw, "(رقم\s+المستند|رقم\s+الوثيقة|document\s*no|documentno)", RegexOptions.IgnoreCase)
         Dim rangeMatch As Match = Regex.Match(raw, "من\s+رقم\s+(\d+)\s+(?:الى|إلى|الي|حتى|لغاية)\s+(?:رقم\s*)?(\d+)", RegexOptions.IgnoreCase)
         ' The dash range is tried only when no yyyy-M-d style date is present. Otherwise the year
@@ -451,7 +451,7 @@ Public NotInheritable Class SilaInvoiceReapprovalService
 
         ' Checked after the range patterns, so a text holding both a range and an "all" word stays
         ' a number range.
-        If SilaCanonicalTerms.ContainsAny(normalized, New String() {"جميع", "كل فواتير", "كل فواتير المبيعات", "فواتير المبيعات كلها", "كلها"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalized, New String() {"جميع", "كل فواتير", "كل فواتير المبيعات", "فواتير المبيعات كلها", "كلها"}) Then
             draft.ScopeType = "all"
             draft.AllSheets = True
             Return
@@ -510,7 +510,7 @@ Public NotInheritable Class SilaInvoiceReapprovalService
                                             logContext As SilaAiLogContext)
         ' An explicit "دفتر N" wins when N is a sales sheet. Permission is not checked here;
         ' EnsureSheetResolved checks it before any query.
-        Dim sheetMatch As Match = Regex.Match(SilaCanonicalTerms.NormalizeDigitsToWestern(If(userText, "")), "دفتر\s+(\d+)", RegexOptions.IgnoreCase)
+        Dim sheetMatch As Match = Regex.Match(VelratoCanonicalTerms.NormalizeDigitsToWestern(If(userText, "")), "دفتر\s+(\d+)", RegexOptions.IgnoreCase)
         If sheetMatch.Success Then
             Dim sheetId As Integer = Integer.Parse(sheetMatch.Groups(1).Value, CultureInfo.InvariantCulture)
             Dim directSheet As DataRow = LoadSalesSheetById(sheetId, logContext)
@@ -525,12 +525,12 @@ Public NotInheritable Class SilaInvoiceReapprovalService
         Dim sheets As DataTable = LoadSalesSheets(logContext)
         If sheets Is Nothing Then Return
 
-        Dim normalized As String = SilaCanonicalTerms.NormalizeArabic(userText).ToLowerInvariant()
+        Dim normalized As String = VelratoCanonicalTerms.NormalizeArabic(userText).ToLowerInvariant()
         Dim matches As New List(Of DataRow)()
         For Each row As DataRow In sheets.Rows
             Dim sheetName As String = Convert.ToString(row("SheetName")).Trim()
             If sheetName = "" Then Continue For
-            Dim normalizedSheet As String = SilaCanonicalTerms.NormalizeArabic(sheetName).ToLowerInvariant()
+            Dim normalizedSheet As String = VelratoCanonicalTerms.NormalizeArabic(sheetName).ToLowerInvariant()
             ' A sheet matches when its normalized name appears anywhere in the normalized text.
             ' Only exactly one match selects a sheet; none or several leave it for the picker.
             If normalized.Contains(normalizedSheet) Then matches.Add(row)
@@ -936,21 +936,21 @@ ORDER BY b.FatoraID"
         Dim rows As New List(Of InlineKeyboardButton())()
         If allowExecute Then
             rows.Add(New InlineKeyboardButton() {
-                SilaTelegramInlinePicker.BuildCallbackButton("تنفيذ إعادة الاعتماد", "invreapp_exec|" & sessionId, Nothing)
+                VelratoTelegramInlinePicker.BuildCallbackButton("تنفيذ إعادة الاعتماد", "invreapp_exec|" & sessionId, Nothing)
             })
         End If
         ' The callback prefixes are written out literally and must equal the Action constants, or
         ' IsCallbackAction and ProcessCallback will not recognize them.
         If allowBatch Then
             rows.Add(New InlineKeyboardButton() {
-                SilaTelegramInlinePicker.BuildCallbackButton("تنفيذ على دفعات", "invreapp_batch|" & sessionId, Nothing)
+                VelratoTelegramInlinePicker.BuildCallbackButton("تنفيذ على دفعات", "invreapp_batch|" & sessionId, Nothing)
             })
         End If
         rows.Add(New InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton("تنفيذ كتجربة فقط / Dry Run", "invreapp_dry|" & sessionId, Nothing)
+            VelratoTelegramInlinePicker.BuildCallbackButton("تنفيذ كتجربة فقط / Dry Run", "invreapp_dry|" & sessionId, Nothing)
         })
         rows.Add(New InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton("إلغاء", "invreapp_cancel|" & sessionId, Nothing)
+            VelratoTelegramInlinePicker.BuildCallbackButton("إلغاء", "invreapp_cancel|" & sessionId, Nothing)
         })
         Return New InlineKeyboardMarkup(rows)
     End Function
@@ -958,10 +958,10 @@ ORDER BY b.FatoraID"
     Private Shared Function BuildBatchContinuationKeyboard(sessionId As String) As InlineKeyboardMarkup
         Dim rows As New List(Of InlineKeyboardButton())() From {
             New InlineKeyboardButton() {
-                SilaTelegramInlinePicker.BuildCallbackButton("متابعة الدفعة التالية", "invreapp_next|" & sessionId, Nothing)
+                VelratoTelegramInlinePicker.BuildCallbackButton("متابعة الدفعة التالية", "invreapp_next|" & sessionId, Nothing)
             },
             New InlineKeyboardButton() {
-                SilaTelegramInlinePicker.BuildCallbackButton("إيقاف", "invreapp_stop|" & sessionId, Nothing)
+                VelratoTelegramInlinePicker.BuildCallbackButton("إيقاف", "invreapp_stop|" & sessionId, Nothing)
             }
         }
         Return New InlineKeyboardMarkup(rows)
@@ -977,7 +977,7 @@ ORDER BY b.FatoraID"
                 Dim callbackData As String = "invreapp_sheet|" & sessionId & "|" & sheetOption.EntityId.ToString(CultureInfo.InvariantCulture)
                 Dim label As String = sheetOption.EntityId.ToString(CultureInfo.InvariantCulture) & " - " & sheetOption.Label
                 rows.Add(New InlineKeyboardButton() {
-                    SilaTelegramInlinePicker.BuildCallbackButton(label, callbackData, logContext)
+                    VelratoTelegramInlinePicker.BuildCallbackButton(label, callbackData, logContext)
                 })
             Next
         End If

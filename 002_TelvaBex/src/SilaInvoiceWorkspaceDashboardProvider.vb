@@ -23,19 +23,19 @@ Public NotInheritable Class SilaInvoiceWorkspaceDashboardProvider
 
     Public ReadOnly Property CanViewAmounts As Boolean Implements ISilaWorkspaceDashboardProvider.CanViewAmounts
         Get
-            Return SilaSalesWorkspaceDataService.CanCurrentUserViewAmounts()
+            Return VelratoSalesWorkspaceDataService.CanCurrentUserViewAmounts()
         End Get
     End Property
 
     Public Function LoadSheetsAsync(cancellationToken As CancellationToken) As Task(Of DataTable) Implements ISilaWorkspaceDashboardProvider.LoadSheetsAsync
-        Return SilaSalesWorkspaceDataService.LoadAllowedSheetsAsync(_profile.DocumentTypes, cancellationToken)
+        Return VelratoSalesWorkspaceDataService.LoadAllowedSheetsAsync(_profile.DocumentTypes, cancellationToken)
     End Function
 
     Public Function LoadAnalyticsAsync(context As SilaWorkspaceDashboardContext, cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot) Implements ISilaWorkspaceDashboardProvider.LoadAnalyticsAsync
-        Return SilaSalesWorkspaceDataService.LoadAnalyticsAsync(context, cancellationToken)
+        Return VelratoSalesWorkspaceDataService.LoadAnalyticsAsync(context, cancellationToken)
     End Function
 
     Public Function LoadMovementPageAsync(context As SilaWorkspaceDashboardContext, cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage) Implements ISilaWorkspaceDashboardProvider.LoadMovementPageAsync
-        Return SilaSalesWorkspaceDataService.LoadMovementPageAsync(context, cancellationToken)
+        Return VelratoSalesWorkspaceDataService.LoadMovementPageAsync(context, cancellationToken)
     End Function
 End Class

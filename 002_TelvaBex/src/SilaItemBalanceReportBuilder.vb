@@ -199,7 +199,7 @@ Public NotInheritable Class SilaItemBalanceReportBuilder
     ''' </summary>
     Private Shared Function NormalizeColumnName(value As String) As String
 
-        Return SilaCanonicalTerms.NormalizeArabic(If(value, "")) _
+        Return VelratoCanonicalTerms.NormalizeArabic(If(value, "")) _
         .Replace(" ", "") _
         .Replace("_", "") _
         .ToLowerInvariant()

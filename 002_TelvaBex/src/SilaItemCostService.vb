@@ -91,7 +91,7 @@ Public NotInheritable Class SilaItemCostService
                                     "INNER JOIN dbo.TblSheet s ON s.SheetID=h.DocumentType " &
                                     "WHERE h.ItemID=@item_id AND ISNULL(s.DocumentType,0) NOT IN (5,13,17,18) " &
                                     "AND ISNULL(f.DocumentWait,1)<>1 AND ISNULL(f.Del,0)<>1 " & sheetStopClause &
-                                    "ORDER BY " & SilaInventoryValuationOrder.BuildSql(con, tx, "f", "h") & " OPTION (OPTIMIZE FOR (@item_id UNKNOWN))"
+                                    "ORDER BY " & VelratoInventoryValuationOrder.BuildSql(con, tx, "f", "h") & " OPTION (OPTIMIZE FOR (@item_id UNKNOWN))"
                 Using cmd As New SqlCommand(SilaPostingLocks.ReadOnlySql(tx, sql), con, tx)
                     ' OPTIMIZE FOR UNKNOWN stops the cached plan from being built around whichever
                     ' item id happened to run first.
@@ -430,7 +430,7 @@ Public NotInheritable Class SilaItemCostService
             ' عند تنفيذ الاستلام. قبل اكتمال التسعير يتم تخطيه حتى لا يغيّر المتوسط بتكلفة صفرية.
             Dim awaitingSelect As String = If(ColumnExists(con, tx, "dbo.TblDocumentLink", "LinkKind"), "CASE WHEN s.DocumentType=16 AND ISNULL(h.ItemCost,0)=0 AND EXISTS(SELECT 1 FROM dbo.TblDocumentLink k JOIN dbo.TblSheet os ON os.SheetID=k.SourceDocType AND os.DocumentType=17 WHERE k.TargetDocType=h.DocumentType AND k.TargetFatoraID=h.FatoraID AND k.TargetLineID=h.IDNumber AND k.LinkKind=4 AND k.Del=0" & originClause & ") THEN 1 ELSE 0 END", "CAST(0 AS int)")
             Dim readSource As String = SilaInventoryEffectiveMovementProjection.ReadSource(con, tx)
-            Dim valuationOrder As String = SilaInventoryValuationOrder.BuildSql(con, tx, "f", "h")
+            Dim valuationOrder As String = VelratoInventoryValuationOrder.BuildSql(con, tx, "f", "h")
 
             ' The ids go into the IN list as literals, not as parameters, so the 2,000 ids per
             ' chunk are not limited by the parameter count.
@@ -539,7 +539,7 @@ Public NotInheritable Class SilaItemCostService
         If ids.Count = 0 Then Return results
         ' The batched path runs only when every id is positive. Otherwise each id goes through
         ' RefreshItem, which reports its own failure.
-        If SilaPostingPerformanceSwitches.BatchedCost AndAlso Not ids.Any(Function(i) i <= 0L) Then
+        If VelratoPostingPerformanceSwitches.BatchedCost AndAlso Not ids.Any(Function(i) i <= 0L) Then
             Try
                 ' This method never commits or rolls back. The caller owns tx and decides what
                 ' happens to everything written here.
@@ -691,7 +691,7 @@ Public NotInheritable Class SilaItemCostService
         Try
             Dim connectionText As String = con.ConnectionString
             ' A negative user number is stored as 0.
-            Dim user As Long = Math.Max(0L, SilaWorkspaceAuthorizationService.CurrentUserNumber())
+            Dim user As Long = Math.Max(0L, VelratoWorkspaceAuthorizationService.CurrentUserNumber())
             For Each item In changed
                 ' FatoraID is passed before DocumentType.
                 SilaBackdatedCostReplay.NotifySaved(connectionText, item.Value, item.Key, user)

@@ -154,7 +154,7 @@ ORDER BY COUNT(*) DESC, CONVERT(NVARCHAR(100), UnitName) ASC",
         ' Prices and the low-stock level are clamped to zero or above and rounded to 3 places, so
         ' an ItemCost of -5 is saved as 0. ItemMelsavel, ItemType and ItemStopHaraka are always
         ' written as 0.
-        Dim creation = SilaItemCreationService.CreateItem(New VelratoItemCreationRequest() With {
+        Dim creation = VelratoItemCreationService.CreateItem(New VelratoItemCreationRequest() With {
             .ItemName = draft.ItemName,
             .ItemCode = draft.ItemCode,
             .ItemCategoryID = draft.ItemCategoryID,
@@ -216,7 +216,7 @@ ORDER BY COUNT(*) DESC, CONVERT(NVARCHAR(100), UnitName) ASC",
         End If
 
         Dim conStr = SilaSqlExecutor.GetConnectionString()
-        Return SilaItemCreationService.ValidateMasterSelection(New VelratoItemCreationRequest() With {
+        Return VelratoItemCreationService.ValidateMasterSelection(New VelratoItemCreationRequest() With {
             .ItemName = draft.ItemName,
             .ItemCategoryID = draft.ItemCategoryID,
             .CategoryCode = draft.CategoryCode,

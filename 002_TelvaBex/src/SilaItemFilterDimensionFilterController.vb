@@ -171,7 +171,7 @@ Public NotInheritable Class SilaItemFilterDimensionFilterController
     End Sub
 
     Public Sub HandleGroupButtonClick(ByVal e As ButtonPressedEventArgs)
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
             Me.Clear()
         Else
             _groupEditor.ShowPopup()
@@ -179,7 +179,7 @@ Public NotInheritable Class SilaItemFilterDimensionFilterController
     End Sub
 
     Public Sub HandleClassificationButtonClick(ByVal e As ButtonPressedEventArgs)
-        If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
             Me.SelectedClassificationID = Nothing
             _classificationEditor.Text = ""
         Else

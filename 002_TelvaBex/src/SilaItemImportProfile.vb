@@ -119,7 +119,7 @@ Public NotInheritable Class SilaItemImportProfile
 
             Dim LiveRows As List(Of SilaImportRow) = rows.Where(Function(r) r.Status <> SilaImportRowStatus.Skipped).ToList
 
-            Dim Resolver As New SilaItemCategoryPathResolver(SilaItemCategoryHierarchyService.Load(Connection, Nothing))
+            Dim Resolver As New SilaItemCategoryPathResolver(VelratoItemCategoryHierarchyService.Load(Connection, Nothing))
             AddCategoryPreview(LiveRows, Resolver, Preview)
             AddDimensionPreview(LiveRows, Connection, Nothing, Preview)
 
@@ -172,7 +172,7 @@ Public NotInheritable Class SilaItemImportProfile
                     ' using only new-item rows. Any value that would now be created but was not in
                     ' the confirmed preview aborts the save. Values that were previewed but now
                     ' already exist are accepted.
-                    Dim TxHier As VelratoItemCategoryHierarchySnapshot = SilaItemCategoryHierarchyService.Load(Connection, Transaction)
+                    Dim TxHier As VelratoItemCategoryHierarchySnapshot = VelratoItemCategoryHierarchyService.Load(Connection, Transaction)
                     AddCategoryPreview(NewRows, New SilaItemCategoryPathResolver(TxHier), TxLookups)
                     AddDimensionPreview(NewRows, Connection, Transaction, TxLookups)
                     For Each CreatedValue As SilaImportNewValue In TxLookups.NewValues
@@ -211,7 +211,7 @@ Public NotInheritable Class SilaItemImportProfile
                                 UpdatedNote = UpdateExistingItem(Current, Context, Connection, Transaction, Resolver, TxHier, TxCurrencies)
                             Else
                                 Dim CategoryID As Long = EnsureCategory(Current, Resolver, TxHier, CreatedCategories, Connection, Transaction, Context.SaveUser, CreatedCount)
-                                Saved = SilaItemCreationService.CreateItemWithinTransaction(BuildRequest(Current, CategoryID, Context, TxCurrencies), Connection, Transaction)
+                                Saved = VelratoItemCreationService.CreateItemWithinTransaction(BuildRequest(Current, CategoryID, Context, TxCurrencies), Connection, Transaction)
                                 If Not Saved.IsSuccess Then StepError = Saved.UserMessage
                             End If
                         Catch SqlEx As SqlClient.SqlException
@@ -421,7 +421,7 @@ Public NotInheritable Class SilaItemImportProfile
 
         ' Group and classification are passed even when unchanged, carrying the stored IDs. This
         ' way a cleared classification is written as Nothing.
-        Dim UpdateResult As SilaItemUpdateResult = SilaItemCreationService.UpdateItemWithinTransaction(New SilaItemUpdateRequest With {.ItemID = ExistingID, .SaveUser = context.SaveUser, .ItemFilterGroupID = GroupID, .ItemFilterClassificationID = ClassificationID, .ItemValues = Values}, connection, transaction)
+        Dim UpdateResult As VelratoItemUpdateResult = VelratoItemCreationService.UpdateItemWithinTransaction(New VelratoItemUpdateRequest With {.ItemID = ExistingID, .SaveUser = context.SaveUser, .ItemFilterGroupID = GroupID, .ItemFilterClassificationID = ClassificationID, .ItemValues = Values}, connection, transaction)
         ' If() here only replaces a Nothing message. An empty UserMessage is passed through as is.
         If Not UpdateResult.Succeeded Then Throw New InvalidOperationException(If(UpdateResult.UserMessage, "تعذر تعديل الصنف."))
 
@@ -447,7 +447,7 @@ Public NotInheritable Class SilaItemImportProfile
             If row.HasValue("UnitName") AndAlso Not String.Equals(row.GetText("UnitName"), MainUnit.Item2, StringComparison.CurrentCultureIgnoreCase) Then Notes.Add("الوحدة لم تتغير")
             If row.HasValue("ItemSar") Then SetUnitPrice(connection, transaction, MainUnit.Item1, row.GetDecimal("ItemSar", Decimal.Zero))
             If row.HasValue("ItemBarcode") Then BarcodeTargets.Add(Tuple.Create(row.GetText("ItemBarcode"), MainUnit.Item1, True))
-            For Each Extra As String In SilaImportValueParser.SplitMultiValues(row.GetText("ExtraBarcodes"))
+            For Each Extra As String In VelratoImportValueParser.SplitMultiValues(row.GetText("ExtraBarcodes"))
                 BarcodeTargets.Add(Tuple.Create(Extra, MainUnit.Item1, False))
             Next
         ElseIf row.HasValue("ItemBarcode") OrElse row.HasValue("ExtraBarcodes") Then
@@ -588,7 +588,7 @@ Public NotInheritable Class SilaItemImportProfile
                     Dim CategoryData As New VelratoItemCategoryLookup With {.CategoryID = 0, .CategoryName = Resolution.MissingSegments(Index),
                                                                          .ParentCategoryID = If(ParentID > 0, CType(ParentID, Long?), Nothing),
                                                                          .SortOrder = NextSortOrder(connection, transaction, ParentID), .IsActive = True}
-                    Dim Result As VelratoItemMasterSaveResult = SilaItemMasterDataService.SaveCategoryWithinTransaction(CategoryData, connection, transaction, saveUser)
+                    Dim Result As VelratoItemMasterSaveResult = VelratoItemMasterDataService.SaveCategoryWithinTransaction(CategoryData, connection, transaction, saveUser)
                     If Not Result.IsSuccess Then Throw New InvalidOperationException("تعذر إنشاء الفئة «" & Resolution.MissingSegments(Index) & "»: " & Result.Message)
                     CategoryID = Result.EntityID
                     created.Add(CreationKey, CategoryID)
@@ -833,7 +833,7 @@ Public NotInheritable Class SilaItemImportProfile
         ' with no category passes 0.
         Dim CategoryID As Long = row.GetResolvedId("CategoryID")
         If CategoryID <= 0 Then CategoryID = row.GetResolvedId("CategoryAnchorID")
-        Dim SeriesID As Long = SilaItemMasterDataService.ResolveCategorySeriesID(connection, transaction, CategoryID)
+        Dim SeriesID As Long = VelratoItemMasterDataService.ResolveCategorySeriesID(connection, transaction, CategoryID)
         ' Without a category series, use the active default series with the lowest SeriesID. When
         ' no active series row is found, the result is False and a manual code is rejected.
         Dim Sql As String = If(SeriesID > 0, "SELECT TOP(1) AllowManual FROM dbo.TblItemCodeSeries WHERE SeriesID=@ID AND IsActive=1 AND Del=0", "SELECT TOP(1) AllowManual FROM dbo.TblItemCodeSeries WHERE IsDefault=1 AND IsActive=1 AND Del=0 ORDER BY SeriesID")

@@ -165,7 +165,7 @@ Public NotInheritable Class SilaItemJardMemoImportProfile
                 End If
 
                 ' تحقق قبل الحفظ أن فئة الصنف مسموحة في الوضع الحالي (مسموحة / غير مسموحة).
-                If Not SilaItemCategorySheetService.IsItemAllowed(connection, Nothing, context.DocumentType_Sheet, itemId) Then
+                If Not VelratoItemCategorySheetService.IsItemAllowed(connection, Nothing, context.DocumentType_Sheet, itemId) Then
                     row.AddError("ItemName", "الصنف غير مسموح ضمن فئات أصناف دفتر مذكرة الجرد الحالي.")
                     Continue For
                 End If

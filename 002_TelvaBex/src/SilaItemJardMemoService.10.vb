@@ -67,7 +67,7 @@ WHERE dc.parent_object_id=OBJECT_ID(N'dbo.TblFatoraHaraka') AND c.is_identity=0 
         ' A zero or negative unit factor is replaced by 1, so the calculator and the stored
         ' UnitKmia never get a non-positive factor.
         If unitKmia <= 0D Then unitKmia = 1D
-        Dim calc = SilaInventoryCountCalculator.Calculate(
+        Dim calc = VelratoInventoryCountCalculator.Calculate(
             SafeDec(count("BookKmia")),
             physicalKmia,
             unitKmia,
@@ -181,7 +181,7 @@ WHERE dc.parent_object_id=OBJECT_ID(N'dbo.TblFatoraHaraka') AND c.is_identity=0 
         line As DataRow,
         currId As Integer
     ) As IDictionary(Of String, Object)
-        Dim calc = SilaInventoryCountCalculator.Calculate(
+        Dim calc = VelratoInventoryCountCalculator.Calculate(
             SafeDec(line("BookKmia")),
             SafeDec(line("PhysicalKmia")),
             SafeDec(line("UnitKmia")),
@@ -345,7 +345,7 @@ WHERE dc.parent_object_id=OBJECT_ID(N'dbo.TblFatoraHaraka') AND c.is_identity=0 
         Dim finalCosts As New Dictionary(Of Long, Decimal)()
         For Each line As DataRow In lines.Rows
             Dim itemId = Convert.ToInt64(SafeDec(line("ItemID")))
-            Dim itemCost = SilaInventoryCountCalculator.RoundUnitCost(SafeDec(line("ItemCost")))
+            Dim itemCost = VelratoInventoryCountCalculator.RoundUnitCost(SafeDec(line("ItemCost")))
             ' Lines without a positive ItemID are ignored for costing.
             If itemId <= 0 Then Continue For
             ' Several lines of one item must share a rounded cost within 0.0000005. Otherwise
@@ -377,7 +377,7 @@ WHERE dc.parent_object_id=OBJECT_ID(N'dbo.TblFatoraHaraka') AND c.is_identity=0 
                 Dim itemId = itemIds(offset + index)
                 ' Results come back in statement order, so result index equals the item's position
                 ' in this batch.
-                Dim previousCost = SilaInventoryCountCalculator.RoundUnitCost(SafeDec(BatchedScalar(costs, index)))
+                Dim previousCost = VelratoInventoryCountCalculator.RoundUnitCost(SafeDec(BatchedScalar(costs, index)))
                 AppendBatchedStatement(
                     updateBatch,
                     updateParameters,

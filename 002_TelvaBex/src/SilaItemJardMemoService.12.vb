@@ -401,7 +401,7 @@ WHERE JardSessionLineID=@line_id"
 
                 ' Recompute Ajez/Zyada/Aljard from the stored book balance, the counted
                 ' physical and the fresh book balance.
-                Dim roll As VelratoItemJardRollForwardResult = SilaInventoryCountCalculator.RollForward(
+                Dim roll As VelratoItemJardRollForwardResult = VelratoInventoryCountCalculator.RollForward(
                     SafeDec(row("BookKmia")), SafeDec(row("KmiaJard")), newBook, SafeDec(row("ItemCost")))
 
                 AppendBatchedStatement(rollSql, rollParams, i, RecalculateLineSql,

@@ -216,7 +216,7 @@ WHERE ISNULL(Del,0)<>1"
             status = ""
         End If
 
-        Using cn As New SqlConnection(SilaDocumentClassificationRuntime.DisplaySource(GetConnectionString()))
+        Using cn As New SqlConnection(VelratoDocumentClassificationRuntime.DisplaySource(GetConnectionString()))
             cn.Open()
             Using tx = cn.BeginTransaction(System.Data.IsolationLevel.ReadCommitted)
                 EnsureSheetAllowedForCurrentUser(cn, tx, sheetId)

@@ -112,7 +112,7 @@ ORDER BY CASE WHEN ISNULL(u.UnitDefult,0)=1 THEN 0 ELSE 1 END", con)
         If itemCost < 0D Then Throw New Exception("تكلفة الصنف لا يمكن أن تكون سالبة.")
         ' The cost is rounded here, so the same rounding applies whether the line is new or
         ' replaces an earlier one.
-        itemCost = SilaInventoryCountCalculator.RoundUnitCost(itemCost)
+        itemCost = VelratoInventoryCountCalculator.RoundUnitCost(itemCost)
         EnsureSchema()
         Using con As New SqlConnection(GetConnectionString())
             con.Open()

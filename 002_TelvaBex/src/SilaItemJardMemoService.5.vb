@@ -282,7 +282,7 @@ Partial Public NotInheritable Class SilaItemJardMemoService
             Dim itemCost As Decimal = If(request.RequestedItemCost.HasValue, request.RequestedItemCost.Value, SafeDec(dtItem("ItemCost")))
             ' The cost is rounded once, so the stored ItemCost and every value derived from it use
             ' the same figure.
-            itemCost = SilaInventoryCountCalculator.RoundUnitCost(itemCost)
+            itemCost = VelratoInventoryCountCalculator.RoundUnitCost(itemCost)
 
             Dim slahiaValue As Object = ParseSqlDateOrDbNull(request.SlahiaDateText)
             Dim addSlahiaBalance As Boolean = SafeDec(dtItem("ItemHasSlahia")) = 1
@@ -327,7 +327,7 @@ Partial Public NotInheritable Class SilaItemJardMemoService
             If unitFactor <= 0D Then unitFactor = 1D
 
             Dim calculation As VelratoInventoryCountResult =
-        SilaInventoryCountCalculator.Calculate(accountQty, request.PhysicalQty, unitFactor, itemCost)
+        VelratoInventoryCountCalculator.Calculate(accountQty, request.PhysicalQty, unitFactor, itemCost)
 
             ' An undated expiry item with a nonzero book or physical quantity gets a warning. A
             ' manual entry with a nonzero physical quantity throws instead, which fails the whole
@@ -381,10 +381,10 @@ Partial Public NotInheritable Class SilaItemJardMemoService
             ' The calculation uses the snapshot bookKmia, not the current accountQty. RollForward
             ' then carries the gap between the snapshot and the current balance.
             Dim calculationAtCount As VelratoInventoryCountResult =
-        SilaInventoryCountCalculator.Calculate(bookKmia, request.PhysicalQty, unitFactor, itemCost)
+        VelratoInventoryCountCalculator.Calculate(bookKmia, request.PhysicalQty, unitFactor, itemCost)
 
             Dim rollForwardValues As VelratoItemJardRollForwardResult =
-        SilaInventoryCountCalculator.RollForward(
+        VelratoInventoryCountCalculator.RollForward(
             bookKmia,
             calculationAtCount.PhysicalBaseQuantity,
             accountQty,

@@ -240,7 +240,7 @@ WHERE l.SessionID=@session_id AND ISNULL(l.Del,0)<>1 AND ISNULL(l.JardDone,0)=1"
                     Dim ratio As Decimal = 1D
                     Dim itemCost As Decimal = SafeDec(row("ItemCost"))
 
-                    Dim countResult As VelratoInventoryCountResult = SilaInventoryCountCalculator.Calculate(storeMelsavel, unitCount, ratio, itemCost)
+                    Dim countResult As VelratoInventoryCountResult = VelratoInventoryCountCalculator.Calculate(storeMelsavel, unitCount, ratio, itemCost)
 
                     preview.RowCount += 1
                     ' Shortage is tested first, so each row lands in exactly one of shortage,

@@ -255,7 +255,7 @@ ORDER BY l.JardSessionLineID", con, tx)
             If convertFactor <= 0D Then
                 Throw New Exception("معامل وحدة الصنف " & itemLabel & " غير صالح.")
             End If
-            Dim calcResult As VelratoInventoryCountResult = SilaInventoryCountCalculator.Calculate(
+            Dim calcResult As VelratoInventoryCountResult = VelratoInventoryCountCalculator.Calculate(
                 SafeDec(r("BookKmia")), countedRaw, convertFactor, unitCost)
             ' Only a nonzero counted base quantity needs an expiry date. A line counted at zero
             ' may stay undated.

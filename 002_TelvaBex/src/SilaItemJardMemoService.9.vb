@@ -176,7 +176,7 @@ WHERE m.JardSessionID<>@session_id AND ISNULL(m.Del,0)<>1 AND ISNULL(l.Del,0)<>1
             End If
             ' Costs are rounded before comparison. The tolerance of 0.0000005 is half a unit at
             ' scale 6, so two lines of one item must agree once rounded.
-            Dim previousCost As Decimal = SilaInventoryCountCalculator.RoundUnitCost(SafeDec(line("PreviousItemCost")))
+            Dim previousCost As Decimal = VelratoInventoryCountCalculator.RoundUnitCost(SafeDec(line("PreviousItemCost")))
             If previousCosts.ContainsKey(itemId) AndAlso Math.Abs(previousCosts(itemId) - previousCost) > 0.0000005D Then
                 inconsistent.Add(itemId)
             End If
@@ -304,7 +304,7 @@ WHERE JardSessionLineID=@line_id"
 
         ' The argument order is counted book quantity, counted physical quantity, current book
         ' quantity, then unit cost.
-        Dim result As VelratoItemJardRollForwardResult = SilaInventoryCountCalculator.RollForward(
+        Dim result As VelratoItemJardRollForwardResult = VelratoInventoryCountCalculator.RollForward(
             SafeDec(line("BookKmia")),
             SafeDec(line("KmiaJard")),
             currentBook,

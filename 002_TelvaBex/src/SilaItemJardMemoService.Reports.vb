@@ -204,7 +204,7 @@ Partial Public NotInheritable Class SilaItemJardMemoService
             ' roll-forward uses the current book balance, not the saved Ajez and Zyada.
             If physicalForCheck >= 0D AndAlso costForCheck >= 0D Then
                 Dim rollForwardKmia = SafeDec(row("KmiaJard"))
-                Dim rof = SilaInventoryCountCalculator.RollForward(SafeDec(row("BookKmia")), rollForwardKmia, SafeDec(row("CurrentStoreMelsavel")), costForCheck)
+                Dim rof = VelratoInventoryCountCalculator.RollForward(SafeDec(row("BookKmia")), rollForwardKmia, SafeDec(row("CurrentStoreMelsavel")), costForCheck)
                 If rof.ShortageQuantity > 0D OrElse rof.SurplusQuantity > 0D Then
                     ' A quantity difference whose value is not positive, as with zero cost, is
                     ' flagged here and is still counted below as a shortage or surplus.

@@ -36,7 +36,7 @@ Public NotInheritable Class SilaItemJardPostingService
         ' are either swallowed or turned into a warning instead of being thrown.
         If result.FatoraID > 0 Then
             Try
-                SilaBackdatedCostReplay.NotifySaved(ConnectionString(), result.FatoraID, request.SheetID, Math.Max(0L, SilaWorkspaceAuthorizationService.CurrentUserNumber()))
+                SilaBackdatedCostReplay.NotifySaved(ConnectionString(), result.FatoraID, request.SheetID, Math.Max(0L, VelratoWorkspaceAuthorizationService.CurrentUserNumber()))
             Catch
             End Try
         End If
@@ -131,7 +131,7 @@ Public NotInheritable Class SilaItemJardPostingService
             If Math.Abs(currentStockBalance - request.ExpectedBookQuantity) > 0.0001D Then Throw New Exception("تغير رصيد الصنف بعد قراءة بيانات الجرد. أعد تحميل الصنف ثم راجع الكمية الفعلية.")
         End If
 
-        result.Calculation = SilaInventoryCountCalculator.Calculate(bookQuantity, request.PhysicalQuantity, request.UnitFactor, request.BaseItemCost)
+        result.Calculation = VelratoInventoryCountCalculator.Calculate(bookQuantity, request.PhysicalQuantity, request.UnitFactor, request.BaseItemCost)
         If result.Calculation.BaseItemCost <= 0D Then Throw New Exception("تكلفة الوحدة الأساسية يجب أن تكون أكبر من صفر قبل حفظ الجرد.")
         ' Classification is checked only for new documents. An edit keeps the level already stored
         ' on the header.
@@ -435,7 +435,7 @@ WHERE i.ItemID=@item_id AND ISNULL(i.Del,0)<>1",
     End Sub
 
     Private Shared Sub ValidateItemAllowedForSheet(con As SqlConnection, tx As SqlTransaction, sheetId As Long, itemId As Long)
-        If Not SilaItemCategorySheetService.IsItemAllowed(con, tx, sheetId, itemId) Then
+        If Not VelratoItemCategorySheetService.IsItemAllowed(con, tx, sheetId, itemId) Then
             Throw New Exception("الصنف غير مسموح ضمن فئات أصناف دفتر الجرد الحالي.")
         End If
     End Sub

@@ -83,7 +83,7 @@ Public NotInheritable Class SilaItemLegacyDimensionsMigrationService
         ' Empty codes are already rejected above, so this counts true duplicates only.
         If Scalar(connection, transaction, "SELECT COUNT(*)-COUNT(DISTINCT CategoryCode) FROM dbo.TblItemCategory") <> 0 Then Return "ITEM_CATEGORY_CODE_DUPLICATED"
         ' Any exception from loading the hierarchy propagates rather than becoming a failure code.
-        SilaItemCategoryHierarchyService.Load(connection, transaction)
+        VelratoItemCategoryHierarchyService.Load(connection, transaction)
         Return ""
     End Function
 
@@ -174,7 +174,7 @@ Public NotInheritable Class SilaItemLegacyDimensionsMigrationService
             ' If no default active series exists, Scalar yields 0.
             Dim series = Scalar(connection, transaction, "SELECT TOP(1) SeriesID FROM dbo.TblItemCodeSeries WHERE IsDefault=1 AND IsActive=1 AND Del=0 ORDER BY SeriesID")
             For Each row As DataRow In pending.Rows
-                Dim code = SilaItemCodeService.ReserveNextCode(series, connection, transaction)
+                Dim code = VelratoItemCodeService.ReserveNextCode(series, connection, transaction)
                 ' The ItemCode IS NULL guard never overwrites a code set in the meantime. Codes
                 ' are reserved in ItemID order.
                 Execute(connection, transaction, "UPDATE dbo.TblItem SET ItemCode=@Code WHERE ItemID=@ID AND ItemCode IS NULL", New SqlParameter("@Code", code), New SqlParameter("@ID", row("ItemID")))

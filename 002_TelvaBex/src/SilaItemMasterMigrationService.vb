@@ -165,7 +165,7 @@ Partial Public NotInheritable Class SilaItemMasterMigrationService
         For Each row As DataRow In legacyItems.Rows
             Dim legacyGroup = SafeString(row("LegacyGroup"))
             Dim legacyClassification = SafeString(row("LegacyClassification"))
-            result.Items.Add(New SilaItemMasterMigrationItemResult() With {
+            result.Items.Add(New VelratoItemMasterMigrationItemResult() With {
                 .ItemID = Convert.ToInt64(row("ItemID"), CultureInfo.InvariantCulture),
                 .LegacyDisplayName = (legacyGroup & " / " & legacyClassification).Trim(),
                 .NormalizedDisplayName = (SafeString(row("NormalizedGroup")) & " / " & SafeString(row("NormalizedClassification"))).Trim(),

@@ -129,10 +129,10 @@ Public NotInheritable Class SilaItemMasterMigrationSqlService
             Dim filterMigration = SilaItemLegacyDimensionsMigrationService.MigrateWithinTransaction(connection, transaction, request.ApplicationVersion, request.AppliedUser)
             Dim itemFilterDimensionsNeeded = filterMigration.Status = SilaItemMasterMigrationStatus.Migrated
             stage = "SheetScopeViews"
-            Dim sheetScopeMigration = SilaItemSheetScopeViewMigrationService.MigrateWithinTransaction(connection, transaction, request.ApplicationVersion, request.AppliedUser)
+            Dim sheetScopeMigration = VelratoItemSheetScopeViewMigrationService.MigrateWithinTransaction(connection, transaction, request.ApplicationVersion, request.AppliedUser)
             Dim sheetScopeViewsNeeded = sheetScopeMigration.Status = SilaItemMasterMigrationStatus.Migrated
             stage = "OrderPrintCategoryViews"
-            Dim orderPrintCategoryMigration = SilaOrderPrintCategoryViewMigrationService.MigrateWithinTransaction(connection, transaction, request.ApplicationVersion, request.AppliedUser)
+            Dim orderPrintCategoryMigration = VelratoOrderPrintCategoryViewMigrationService.MigrateWithinTransaction(connection, transaction, request.ApplicationVersion, request.AppliedUser)
             Dim orderPrintCategoryViewsNeeded = orderPrintCategoryMigration.Status = SilaItemMasterMigrationStatus.Migrated
             stage = "CategoryPrinterViews"
             ' Category printer routing runs after the order print category views and the item
@@ -390,7 +390,7 @@ Public NotInheritable Class SilaItemMasterMigrationSqlService
         ' follows on later lines.
         Dim diagnostic = "MIGRATION Stage=" & stage & " Rollback=" & rollbackState &
             " Sql=" & If(sqlSignatures.Count = 0, "None", String.Join(",", sqlSignatures.ToArray())) &
-            If(missingFunctionName = "", "", " Fn=" & missingFunctionName) & " | " & SilaItemMasterDiagnosticSanitizer.ForLocalLog(technicalDiagnostic)
+            If(missingFunctionName = "", "", " Fn=" & missingFunctionName) & " | " & VelratoItemMasterDiagnosticSanitizer.ForLocalLog(technicalDiagnostic)
         diagnostic &= Environment.NewLine & technicalDiagnostic
         If rollbackException IsNot Nothing Then
             diagnostic &= Environment.NewLine & "ROLLBACK_FAILED: " & SilaItemMasterMigrationSqlService.TechnicalDiagnostic(rollbackException)

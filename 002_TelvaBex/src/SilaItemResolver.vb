@@ -24,7 +24,7 @@ Public NotInheritable Class SilaItemResolver
         ' Digits are converted to Western form so that a number typed in other digits still parses
         ' as an item number and reaches the barcode resolver. The code search below uses the
         ' unconverted input.
-        Dim normalizedDigits As String = SilaCanonicalTerms.NormalizeDigitsToWestern(normalizedInput).Trim()
+        Dim normalizedDigits As String = VelratoCanonicalTerms.NormalizeDigitsToWestern(normalizedInput).Trim()
 
         Dim identifierRows As DataTable = SearchByCode(normalizedInput)
         Dim historicalEntityForId As VelratoEntityRef = Nothing
@@ -43,7 +43,7 @@ Public NotInheritable Class SilaItemResolver
         End If
         ' Decide weighs the active ItemCode matches against the item found by number. Any status
         ' other than the three handled below falls through to the later stages.
-        Dim identifierDecision = SilaItemIdentifierResolutionCore.Decide(activeMatchIds, historicalItemId)
+        Dim identifierDecision = VelratoItemIdentifierResolutionCore.Decide(activeMatchIds, historicalItemId)
         Select Case identifierDecision.Status
             Case SilaItemIdentifierResolutionStatus.CodeMatch
                 ' If the selected ID is not among the code rows, nothing is returned here and
@@ -231,8 +231,8 @@ Public NotInheritable Class SilaItemResolver
 
         ' Any mode other than "exact" or "prefix" is treated as a contains search.
         Dim condition As String = ""
-        Dim normExpr As String = SilaCanonicalTerms.SqlNormExpr("ItemName")
-        Dim normParam As String = SilaCanonicalTerms.SqlNormExpr("@term")
+        Dim normExpr As String = VelratoCanonicalTerms.SqlNormExpr("ItemName")
+        Dim normParam As String = VelratoCanonicalTerms.SqlNormExpr("@term")
 
         Select Case mode
             Case "exact"
@@ -248,7 +248,7 @@ Public NotInheritable Class SilaItemResolver
         Return SilaSqlExecutor.ExecuteLookup(
             String.Format(sql, condition),
             New SqlParameter() {
-                New SqlParameter("@term", SqlDbType.NVarChar, 300) With {.Value = SilaCanonicalTerms.NormalizeArabic(term)}
+                New SqlParameter("@term", SqlDbType.NVarChar, 300) With {.Value = VelratoCanonicalTerms.NormalizeArabic(term)}
             }, Nothing)
     End Function
 
@@ -262,7 +262,7 @@ Public NotInheritable Class SilaItemResolver
         For Each alternateColumn In alternateColumns
             If SilaRuntimeSchemaInspector.HasDatabaseColumn("TblItem", alternateColumn) Then
                 conditions.Add(If(alternateColumn = "ItemSecondName",
-                    SilaCanonicalTerms.SqlNormExpr(alternateColumn) & " = " & SilaCanonicalTerms.SqlNormExpr("@term"),
+                    VelratoCanonicalTerms.SqlNormExpr(alternateColumn) & " = " & VelratoCanonicalTerms.SqlNormExpr("@term"),
                     "LTRIM(RTRIM(ISNULL(" & alternateColumn & ",N''))) = @raw"))
             End If
         Next
@@ -279,7 +279,7 @@ Public NotInheritable Class SilaItemResolver
             "  AND (" & String.Join(" OR ", conditions) & ")" & vbLf &
             "ORDER BY ItemName",
             New SqlParameter() {
-                New SqlParameter("@term", SqlDbType.NVarChar, 300) With {.Value = SilaCanonicalTerms.NormalizeArabic(term)},
+                New SqlParameter("@term", SqlDbType.NVarChar, 300) With {.Value = VelratoCanonicalTerms.NormalizeArabic(term)},
                 New SqlParameter("@raw", SqlDbType.NVarChar, 300) With {.Value = term.Trim()}
             }, Nothing)
     End Function
@@ -299,9 +299,9 @@ Public NotInheritable Class SilaItemResolver
         Dim scoreTerms As New List(Of String)()
         Dim parameters As New List(Of SqlParameter)()
 
-        Dim normName As String = SilaCanonicalTerms.SqlNormExpr("ItemName")
-        Dim normFullName As String = SilaCanonicalTerms.SqlNormExpr("ItemFullName")
-        parameters.Add(New SqlParameter("@fullTerm", SqlDbType.NVarChar, 300) With {.Value = SilaCanonicalTerms.NormalizeArabic(term)})
+        Dim normName As String = VelratoCanonicalTerms.SqlNormExpr("ItemName")
+        Dim normFullName As String = VelratoCanonicalTerms.SqlNormExpr("ItemFullName")
+        parameters.Add(New SqlParameter("@fullTerm", SqlDbType.NVarChar, 300) With {.Value = VelratoCanonicalTerms.NormalizeArabic(term)})
         scoreTerms.Add("CASE WHEN " & normName & " LIKE N'%' + @fullTerm + N'%' THEN 0.70 ELSE 0 END")
         scoreTerms.Add("CASE WHEN " & normFullName & " LIKE N'%' + @fullTerm + N'%' THEN 0.50 ELSE 0 END")
         scoreTerms.Add("CASE WHEN ISNULL(ItemCode, N'') = @fullTerm THEN 1.00 ELSE 0 END")
@@ -344,7 +344,7 @@ Public NotInheritable Class SilaItemResolver
     ''' </summary>
     Private Shared Function BuildSearchTokens(term As String) As List(Of String)
         Dim tokens As New List(Of String)()
-        Dim normalized As String = SilaCanonicalTerms.NormalizeDigitsToWestern(SilaCanonicalTerms.NormalizeArabic(If(term, ""))).Trim()
+        Dim normalized As String = VelratoCanonicalTerms.NormalizeDigitsToWestern(VelratoCanonicalTerms.NormalizeArabic(If(term, ""))).Trim()
         If normalized = "" Then Return tokens
 
         For Each piece In normalized.Split(New Char() {" "c, ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)

@@ -28,7 +28,7 @@ Using connection = New SqlConnection(RequireConnectionString(connectionString))
             End Using
             ' The reservation runs in the same transaction as the lock, so a failure rolls back
             ' both.
-            Dim code = SilaItemCodeService.ReserveNextCode(seriesId, connection, transaction)
+            Dim code = VelratoItemCodeService.ReserveNextCode(seriesId, connection, transaction)
             transaction.Commit()
             Return code
         Catch
@@ -45,7 +45,7 @@ Using connection = New SqlConnection(RequireConnectionString(connectionString))
     connection.Open()
     Using transaction = connection.BeginTransaction(IsolationLevel.ReadCommitted)
         Try
-            Dim result = SilaItemCodeService.ValidateManualCode(code, connection, transaction, itemId)
+            Dim result = VelratoItemCodeService.ValidateManualCode(code, connection, transaction, itemId)
             transaction.Commit()
             Return result
         Catch

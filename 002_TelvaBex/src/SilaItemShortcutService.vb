@@ -95,12 +95,12 @@ Public NotInheritable Class SilaItemShortcutService
 #Region "Read model"
 
     Private Shared Sub BuildSet(result As VelratoItemShortcutSet, pagesTable As DataTable, buttonsTable As DataTable, sheetId As Long)
-        Dim sheetPages As New List(Of SilaItemShortcutPage)()
-        Dim companyPages As New List(Of SilaItemShortcutPage)()
+        Dim sheetPages As New List(Of VelratoItemShortcutPage)()
+        Dim companyPages As New List(Of VelratoItemShortcutPage)()
         For Each row As DataRow In pagesTable.Rows
             ' Page names and icon keys are trimmed and NULL is read as an empty string.
             ' SheetID and PageColor stay Nothing when NULL.
-            Dim page As New SilaItemShortcutPage() With {
+            Dim page As New VelratoItemShortcutPage() With {
                 .IDNumber = Convert.ToInt64(row("IDNumber"), CultureInfo.InvariantCulture),
                 .SheetID = If(IsDBNull(row("SheetID")), CType(Nothing, Long?), Convert.ToInt64(row("SheetID"), CultureInfo.InvariantCulture)),
                 .PageName = If(IsDBNull(row("PageName")), "", Convert.ToString(row("PageName"), CultureInfo.InvariantCulture).Trim()),
@@ -134,7 +134,7 @@ Public NotInheritable Class SilaItemShortcutService
                 .ItemName = If(IsDBNull(row("ItemName")), "", Convert.ToString(row("ItemName"), CultureInfo.InvariantCulture)),
                 .ItemSar = If(IsDBNull(row("ItemSar")), CType(Nothing, Decimal?), Convert.ToDecimal(row("ItemSar"), CultureInfo.InvariantCulture))
             }
-            Dim owner As SilaItemShortcutPage = Nothing
+            Dim owner As VelratoItemShortcutPage = Nothing
             ' Buttons arrive ordered by DisplayOrder and then IDNumber, so each page's Buttons
             ' list keeps that order.
             If pagesById.TryGetValue(button.PageID, owner) Then owner.Buttons.Add(button)
@@ -231,7 +231,7 @@ Public NotInheritable Class SilaItemShortcutService
             ' Buttons of inactive items, deleted buttons and buttons of deleted pages are
             ' excluded here, not in BuildSet.
             Dim buttonsSql = "SELECT b.IDNumber,b.PageID,b.ItemID,b.DisplayOrder,b.ButtonColor,b.Caption,i.ItemName,i.ItemSar FROM dbo.TblItemShortcutButton b INNER JOIN dbo.TblItem i ON i.ItemID=b.ItemID WHERE b.Del=0 AND ISNULL(i.Del,0)<>1 AND EXISTS(SELECT 1 FROM dbo.TblItemShortcutPage p WHERE p.IDNumber=b.PageID AND p.Del=0 AND (p.SheetID IS NULL OR p.SheetID=" & sheetToken & ")) ORDER BY b.DisplayOrder,b.IDNumber"
-            Dim data = Await SilaReadOnlyDataLoader.ExecuteDataSetBatchAsync({pagesSql, buttonsSql}, 30, CancellationToken.None)
+            Dim data = Await VelratoReadOnlyDataLoader.ExecuteDataSetBatchAsync({pagesSql, buttonsSql}, 30, CancellationToken.None)
             BuildSet(result, TableAt(data, 0), TableAt(data, 1), sheetId)
         End If
 

@@ -55,7 +55,7 @@ Public NotInheritable Class SilaItemTaxonomyMigrationService
         EnsureAllMappedCategories(connection, transaction, itemRows, sheetRows, memoRows, appliedUser)
         ' Loaded only after every mapped category exists, so each legacy path below can be
         ' resolved.
-        Dim hierarchy = SilaItemCategoryHierarchyService.Load(connection, transaction)
+        Dim hierarchy = VelratoItemCategoryHierarchyService.Load(connection, transaction)
         SaveItemAuditAndAssignments(connection, transaction, itemRows, hierarchy, appliedUser)
         ConvertSheetRestrictions(connection, transaction, sheetRows, hierarchy)
         ConvertMemoHistory(connection, transaction, memoRows, hierarchy)

@@ -118,10 +118,10 @@ Friend NotInheritable Class SilaJournalLinesProvider
         query.Append("AND ISNULL(a.DocumentWait,0)<>1 AND ISNULL(a.Del,0)<>1")
         ' Closing and opening entries are excluded only when the definition asks and the flag
         ' column exists. Otherwise the request has no effect.
-        If definition.ExcludeClosingJournal AndAlso SilaReportStudioColumnProbe.Exists(ctx, "dbo.TblQaidNo", "IsQaidLast") Then
+        If definition.ExcludeClosingJournal AndAlso VelratoReportStudioColumnProbe.Exists(ctx, "dbo.TblQaidNo", "IsQaidLast") Then
             query.Append(" AND ISNULL(a.IsQaidLast,0)<>1")
         End If
-        If definition.ExcludeOpeningJournal AndAlso SilaReportStudioColumnProbe.Exists(ctx, "dbo.TblQaidNo", "IsQaidFirst") Then
+        If definition.ExcludeOpeningJournal AndAlso VelratoReportStudioColumnProbe.Exists(ctx, "dbo.TblQaidNo", "IsQaidFirst") Then
             query.Append(" AND ISNULL(a.IsQaidFirst,0)<>1")
         End If
         Dim params As New List(Of SqlParameter)()
@@ -152,7 +152,7 @@ Friend NotInheritable Class SilaJournalLinesProvider
         End If
         ' Ordering by entry then IDNumber keeps each entry's lines together and in sequence.
         query.Append(" ORDER BY a.DocumentDate,a.QaidID,b.IDNumber")
-        Return SilaReportScopedReader.Read(ctx, query.ToString(), params, token)
+        Return VelratoReportScopedReader.Read(ctx, query.ToString(), params, token)
     End Function
 
 End Class

@@ -20,23 +20,23 @@ Public NotInheritable Class SilaJournalMovementAnalyzer
     Public Shared Function Analyze(userText As String, logContext As SilaAiLogContext) As SilaAccountingInsightAnalysisResult
         Dim text = SilaAccountingInsightService.Normalize(userText)
 
-        If SilaCanonicalTerms.ContainsAny(text, "غير متوازنة", "غير متوازن", "مدين بدون دائن", "دائن بدون مدين") Then
+        If VelratoCanonicalTerms.ContainsAny(text, "غير متوازنة", "غير متوازن", "مدين بدون دائن", "دائن بدون مدين") Then
             Return AnalyzeUnbalancedJournals(userText, logContext)
         End If
 
-        If SilaCanonicalTerms.ContainsAny(text, "بدون بيان", "بلا بيان", "بدون شرح", "بلا شرح") Then
+        If VelratoCanonicalTerms.ContainsAny(text, "بدون بيان", "بلا بيان", "بدون شرح", "بلا شرح") Then
             Return AnalyzeMissingNotes(userText, logContext)
         End If
 
-        If SilaCanonicalTerms.ContainsAny(text, "حسابات رئيسية", "حساب رئيسي", "ليست تحليلية", "غير تحليلية") Then
+        If VelratoCanonicalTerms.ContainsAny(text, "حسابات رئيسية", "حساب رئيسي", "ليست تحليلية", "غير تحليلية") Then
             Return AnalyzeParentAccountsUsed(userText, logContext)
         End If
 
-        If SilaCanonicalTerms.ContainsAny(text, "مكررة", "تكرار", "مكرر") Then
+        If VelratoCanonicalTerms.ContainsAny(text, "مكررة", "تكرار", "مكرر") Then
             Return AnalyzePossibleDuplicates(userText, logContext)
         End If
 
-        If SilaCanonicalTerms.ContainsAny(text, "حركة حساب", "تحليل حساب", "حساب t", "t-account") Then
+        If VelratoCanonicalTerms.ContainsAny(text, "حركة حساب", "تحليل حساب", "حساب t", "t-account") Then
             Return AnalyzeAccountMovement(userText, logContext)
         End If
 

@@ -17,19 +17,19 @@ Public NotInheritable Class SilaJournalsWorkspaceDashboardProvider
     ''' </summary>
     Public ReadOnly Property CanViewAmounts As Boolean Implements ISilaWorkspaceDashboardProvider.CanViewAmounts
         Get
-            Return SilaJournalsWorkspaceDataService.CanCurrentUserViewAmounts()
+            Return VelratoJournalsWorkspaceDataService.CanCurrentUserViewAmounts()
         End Get
     End Property
 
     Public Function LoadSheetsAsync(cancellationToken As CancellationToken) As Task(Of DataTable) Implements ISilaWorkspaceDashboardProvider.LoadSheetsAsync
-        Return SilaJournalsWorkspaceDataService.LoadAllowedSheetsAsync(cancellationToken)
+        Return VelratoJournalsWorkspaceDataService.LoadAllowedSheetsAsync(cancellationToken)
     End Function
 
     Public Function LoadAnalyticsAsync(context As SilaWorkspaceDashboardContext, cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot) Implements ISilaWorkspaceDashboardProvider.LoadAnalyticsAsync
-        Return SilaJournalsWorkspaceDataService.LoadAnalyticsAsync(context, cancellationToken)
+        Return VelratoJournalsWorkspaceDataService.LoadAnalyticsAsync(context, cancellationToken)
     End Function
 
     Public Function LoadMovementPageAsync(context As SilaWorkspaceDashboardContext, cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage) Implements ISilaWorkspaceDashboardProvider.LoadMovementPageAsync
-        Return SilaJournalsWorkspaceDataService.LoadMovementPageAsync(context, cancellationToken)
+        Return VelratoJournalsWorkspaceDataService.LoadMovementPageAsync(context, cancellationToken)
     End Function
 End Class

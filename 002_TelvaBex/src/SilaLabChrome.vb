@@ -311,13 +311,13 @@ Friend NotInheritable Class SilaLabChrome
         label.Text = text
         Dim tone As System.Drawing.Color
         Select Case kind
-            Case LabGuidanceKind.Success : tone = SilaWorkspaceThemeHelper.SuccessColor
-            Case LabGuidanceKind.Warning : tone = SilaWorkspaceThemeHelper.WarningColor
-            Case LabGuidanceKind.Danger : tone = SilaWorkspaceThemeHelper.DangerColor
+            Case LabGuidanceKind.Success : tone = VelratoWorkspaceThemeHelper.SuccessColor
+            Case LabGuidanceKind.Warning : tone = VelratoWorkspaceThemeHelper.WarningColor
+            Case LabGuidanceKind.Danger : tone = VelratoWorkspaceThemeHelper.DangerColor
             ' Normal guidance passes an empty colour rather than a state colour.
             Case Else : tone = System.Drawing.Color.Empty
         End Select
-        SilaWorkspaceThemeHelper.ApplySemanticForeground(label, tone)
+        VelratoWorkspaceThemeHelper.ApplySemanticForeground(label, tone)
     End Sub
 
     Friend Shared Sub ApplyStateRowStyle(ByVal view As DevExpress.XtraGrid.Views.Grid.GridView, ByVal e As DevExpress.XtraGrid.Views.Grid.RowStyleEventArgs, ByVal stateTint As System.Drawing.Color)

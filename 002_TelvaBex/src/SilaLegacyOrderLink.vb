@@ -22,7 +22,7 @@ Public NotInheritable Class SilaLegacyOrderLink
         ' Any exception while checking the flag or the workflow hides the link.
         Try
             If Not CompanyFlag() Then Return False
-            Return Not SilaOrderWorkflowSettings.IsEnabled(Nothing)
+            Return Not VelratoOrderWorkflowSettings.IsEnabled(Nothing)
         Catch
             Return False
         End Try
@@ -86,7 +86,7 @@ Public NotInheritable Class SilaLegacyOrderLink
                 Convert.ToInt32(flag, System.Globalization.CultureInfo.InvariantCulture) <> 1 Then Return False
         End Using
         ' The workflow check uses the caller's connection and transaction.
-        Return Not SilaOrderWorkflowSettings.IsEnabled(connection, transaction)
+        Return Not VelratoOrderWorkflowSettings.IsEnabled(connection, transaction)
     End Function
 
     ''' <summary>

@@ -16,7 +16,7 @@ Public NotInheritable Class SilaLegacyPermissionProjection
         Dim snapshot As SilaPermissionSnapshot
         Try
             ' The current user reuses the current snapshot. Any other user number is loaded fresh.
-            snapshot = If(userNo = SilaWorkspaceAuthorizationService.CurrentUserNumber(), SilaPermissionEvaluator.CurrentSnapshot(), SilaPermissionEvaluator.LoadSnapshot(userNo))
+            snapshot = If(userNo = VelratoWorkspaceAuthorizationService.CurrentUserNumber(), SilaPermissionEvaluator.CurrentSnapshot(), SilaPermissionEvaluator.LoadSnapshot(userNo))
         Catch
             Return 0
         End Try

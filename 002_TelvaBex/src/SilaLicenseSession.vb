@@ -253,7 +253,7 @@ Public NotInheritable Class SilaLicenseSession
                 ' never repaired.
                 _knownGrouped.Add(_selectionDigest)
                 _knownGroupedAssociations.Add(_identity.AssociationId)
-                SilaActivationLog.Note(
+                VelratoActivationLog.Note(
                     "Grouped",
                     "SelectCompany",
                     "LEGACY_FLAG_BUT_GROUPED_STATE",
@@ -570,7 +570,7 @@ Public NotInheritable Class SilaLicenseSession
         ' Only the replacement path passes serverAccepted. Only there is the lease validated
         ' before acceptance is reported and the rollback of grouped sets is suppressed.
         If response.Outcome = SilaGroupedOutcome.DeviceLease AndAlso Not serverAccepted Is Nothing Then
-            response = SilaGroupedPersistence.Validate(response)
+            response = VelratoGroupedPersistence.Validate(response)
             serverAccepted()
         End If
         Return Commit(work, response, publish)
@@ -640,7 +640,7 @@ Public NotInheritable Class SilaLicenseSession
                 Catch ex As Exception
                     ' Never drop a committed grouped lease because the registry
                     ' write failed; the failure is logged as a pending repair.
-                    SilaActivationLog.Note("Grouped", "RepairFlag",
+                    VelratoActivationLog.Note("Grouped", "RepairFlag",
                                            "REGISTRY_REPAIR_PENDING",
                                            "error=" & ex.GetType().Name)
                 End Try

@@ -75,7 +75,7 @@ Public NotInheritable Class SilaLoginSeedGate
         ' The value name joins the company key, the trimmed upper-case data source and the product
         ' version. A new product version or a different server therefore never reuses an old
         ' result.
-        Return SilaServicePaths.CompanyKey(builder.InitialCatalog) & "|" &
+        Return VelratoServicePaths.CompanyKey(builder.InitialCatalog) & "|" &
                Convert.ToString(builder.DataSource).Trim().ToUpperInvariant() & "|" &
                Convert.ToString(Application.ProductVersion).Trim()
     End Function

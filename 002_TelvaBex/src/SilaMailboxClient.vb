@@ -135,7 +135,7 @@ Partial Public NotInheritable Class SilaMailboxClient
                 Dim items As JArray = TryCast(Member(doc, "items"), JArray)
                 If items IsNot Nothing Then
                     For Each item As JObject In items.OfType(Of JObject)()
-                        Dim entry As New SilaMailboxWorkItem With {
+                        Dim entry As New VelratoMailboxWorkItem With {
                             .ItemId = GuidOf(item, "itemId"),
                             .DeviceKey = GuidOf(item, "deviceKey"),
                             .Name = TextOf(item, "name"),
@@ -176,7 +176,7 @@ Partial Public NotInheritable Class SilaMailboxClient
         If answersBytes Is Nothing OrElse answersBytes.Length = 0 Then Return Local("refused", "empty_answers")
         If answersBytes.Length > MaxAnswersBytes Then Return Local("refused", "answers_too_large")
         ' The digest is taken over exactly the bytes sent, before the request is built.
-        Dim sha As String = SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(answersBytes))
+        Dim sha As String = VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(answersBytes))
         Dim serialText As String = serial.ToString(CultureInfo.InvariantCulture)
         Using http = Await ExchangeAsync(
             Function()
@@ -267,7 +267,7 @@ Partial Public NotInheritable Class SilaMailboxClient
                 Dim devices As JArray = TryCast(Member(doc, "devices"), JArray)
                 If devices IsNot Nothing Then
                     For Each device As JObject In devices.OfType(Of JObject)()
-                        status.Devices.Add(New SilaMailboxDeviceSeen With {
+                        status.Devices.Add(New VelratoMailboxDeviceSeen With {
                             .DeviceKey = GuidOf(device, "deviceKey"),
                             .LastSeenUtc = UtcOf(device, "lastSeenUtc"),
                             .PendingWork = CInt(LongOf(device, "pendingWork")),
@@ -429,7 +429,7 @@ Partial Public NotInheritable Class SilaMailboxClient
             ' The body is checked against the advertised digest; without the header it
             ' is taken as is.
             Dim sha As String = HeaderOf(http.Response, "X-Sila-Sha256").ToLowerInvariant()
-            If sha <> "" AndAlso Not String.Equals(sha, SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(bytes)), StringComparison.Ordinal) Then
+            If sha <> "" AndAlso Not String.Equals(sha, VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(bytes)), StringComparison.Ordinal) Then
                 Return LocalOf(Of VelratoMailboxAnswers)("refused", "sha_mismatch")
             End If
             ' Sha256 is the header value as sent, so it is empty when the service omitted it.
@@ -659,7 +659,7 @@ Partial Public NotInheritable Class SilaMailboxClient
                 Loop
                 ' The final empty block completes the digest over all bytes read.
                 hasher.TransformFinalBlock(New Byte() {}, 0, 0)
-                Return SilaOfflineCrypto.ToHex(hasher.Hash)
+                Return VelratoOfflineCrypto.ToHex(hasher.Hash)
             End Using
         End Using
     End Function
@@ -1020,9 +1020,9 @@ Partial Public NotInheritable Class SilaMailboxClient
                 If challenge = "" Then Return New AuthResult With {.Failure = LocalReply(CInt(HttpStatusCode.BadGateway), "bad_reply")}
                 Dim signature As Byte()
                 Try
-                    signature = SilaOfflineCrypto.Sign(
+                    signature = VelratoOfflineCrypto.Sign(
                         Encoding.UTF8.GetBytes("SILA-MAILBOX-V1" & vbLf & _mailboxId & vbLf & KeyText(_deviceKey) & vbLf & challenge), _devicePrivateKeyXml)
-                Catch ex As SilaOfflineCryptoException
+                Catch ex As VelratoOfflineCryptoException
                     Return New AuthResult With {.Failure = LocalReply(CInt(HttpStatusCode.Unauthorized), "bad_device_key")}
                 End Try
                 Dim answer As New JObject From {

@@ -17,7 +17,7 @@ Public NotInheritable Class SilaMailboxIdentity
     ' Both ends derive it identically.
     '----------------------------------------------------------------------
     Public Shared Function MailboxIdFor(companyPublicKeyXml As String) As String
-        Return SilaOfflineCrypto.ToHex(SilaOfflineFileSync.CompanyKeyId(companyPublicKeyXml))
+        Return VelratoOfflineCrypto.ToHex(VelratoOfflineFileSync.CompanyKeyId(companyPublicKeyXml))
     End Function
 
     '----------------------------------------------------------------------
@@ -30,7 +30,7 @@ Public NotInheritable Class SilaMailboxIdentity
         ' empty, so both ends build identical text. Changing any byte of this format changes
         ' every id.
         Dim canonical As String = "SILA-MAILBOX-ITEM-V1" & vbLf & deviceKey.ToString("D").ToLowerInvariant() & vbLf & firstSeq.ToString(CultureInfo.InvariantCulture) & vbLf & lastSeq.ToString(CultureInfo.InvariantCulture) & vbLf & (If(sha256Hex, String.Empty)).Trim.ToLowerInvariant()
-        Dim digest As Byte() = SilaOfflineCrypto.Sha256Bytes(System.Text.Encoding.UTF8.GetBytes(canonical))
+        Dim digest As Byte() = VelratoOfflineCrypto.Sha256Bytes(System.Text.Encoding.UTF8.GetBytes(canonical))
         Dim bytes(15) As Byte
         ' Only the first 16 of the 32 digest bytes are kept.
         Buffer.BlockCopy(digest, 0, bytes, 0, 16)

@@ -57,10 +57,10 @@ Friend NotInheritable Class SilaMainDeviceAutoRepair
                 _lastAttemptUtc = nowUtc
                 Dim report As VelratoWebRepairReport = SilaWebAutoRepair.RunAutoRepair(companyConnection, registryConnection, "", Function(sessionCount As Integer) False, Nothing, False)
                 Dim message As String = "إصلاح تلقائي من سيلا (رأت الخدمة رفض دخول قاعدة البيانات): " & If(report.Ok, "أُصلحت الصلاحيات وتعود الخدمة خلال دقيقة.", "اكتمل ما أمكن؛ اضغط «إصلاح تلقائي» في شاشة الجهاز الرئيسي للبقية.")
-                SilaServicePaths.WriteLog("service", "AUTO_REPAIR " & report.SummaryLine())
+                VelratoServicePaths.WriteLog("service", "AUTO_REPAIR " & report.SummaryLine())
                 Try
                     ' A failed notice must not lose the message returned to the caller.
-                    SilaWebEvents.Add(message)
+                    VelratoWebEvents.Add(message)
                 Catch ex As Exception
                 End Try
                 Return message
@@ -75,7 +75,7 @@ Friend NotInheritable Class SilaMainDeviceAutoRepair
 
     Private Shared Function ReadSupervisorText() As String
         Try
-            Dim path As String = SilaServicePaths.SupervisorStatusFile
+            Dim path As String = VelratoServicePaths.SupervisorStatusFile
             If Not System.IO.File.Exists(path) Then Return ""
             ' Sharing write and delete lets the status writer keep updating the file while it is
             ' read here.
@@ -91,7 +91,7 @@ Friend NotInheritable Class SilaMainDeviceAutoRepair
 
     Private Shared Function ReadLastAttempt() As DateTime
         Try
-            Dim attempt As SilaAutoRepairAttempt = SilaServicePaths.ReadJson(Of SilaAutoRepairAttempt)(System.IO.Path.Combine(SilaServicePaths.StatusFolder, ThrottleFileName))
+            Dim attempt As SilaAutoRepairAttempt = VelratoServicePaths.ReadJson(Of SilaAutoRepairAttempt)(System.IO.Path.Combine(VelratoServicePaths.StatusFolder, ThrottleFileName))
             ' The later of the file stamp and the in-memory stamp wins, so an unreadable or
             ' deleted file still throttles within this process.
             If attempt IsNot Nothing AndAlso attempt.LastAttemptUtc > _lastAttemptUtc Then Return attempt.LastAttemptUtc
@@ -102,7 +102,7 @@ Friend NotInheritable Class SilaMainDeviceAutoRepair
 
     Private Shared Sub WriteLastAttempt(value As DateTime)
         Try
-            SilaServicePaths.WriteJson(Of SilaAutoRepairAttempt)(System.IO.Path.Combine(SilaServicePaths.StatusFolder, ThrottleFileName), New SilaAutoRepairAttempt With {.LastAttemptUtc = value})
+            VelratoServicePaths.WriteJson(Of SilaAutoRepairAttempt)(System.IO.Path.Combine(VelratoServicePaths.StatusFolder, ThrottleFileName), New SilaAutoRepairAttempt With {.LastAttemptUtc = value})
         Catch ex As Exception
         End Try
     End Sub

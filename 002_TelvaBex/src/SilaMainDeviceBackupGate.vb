@@ -68,7 +68,7 @@ Friend NotInheritable Class SilaMainDeviceExitBackupGate
             Dim claim As SilaMainDeviceClaimSnapshot = SilaMainDeviceClaimRepository.Read(TelvaBexModule.OBJ.SQLconn.ConnectionString)
             If claim Is Nothing OrElse Not claim.TableReady OrElse Not claim.LastBackupUtc.HasValue Then Return False
             Dim intervalHours As Integer = ReadBackupIntervalHours(TelvaBexModule.OBJ.SQLconn.ConnectionString)
-            Return SilaServiceJobKinds.IsRecentBackup(claim.LastBackupUtc, intervalHours, claim.DatabaseUtcNow)
+            Return VelratoServiceJobKinds.IsRecentBackup(claim.LastBackupUtc, intervalHours, claim.DatabaseUtcNow)
         Catch
             Return False
         End Try

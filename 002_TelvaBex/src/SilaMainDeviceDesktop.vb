@@ -37,7 +37,7 @@ Friend NotInheritable Class SilaMainDeviceDesktop
             ' The alert is closed first, so a click always dismisses it, even when the dialog is
             ' not allowed.
             CType(e.AlertForm, Form).Close()
-            If Not SilaPrivateFeatures.IsEligible() Then Return
+            If Not VelratoPrivateFeatures.IsEligible() Then Return
             Dim owner As Form = _alertOwner
             ' The owner form may have closed between showing the alert and the click.
             If owner Is Nothing OrElse owner.IsDisposed Then Return
@@ -93,7 +93,7 @@ Friend NotInheritable Class SilaMainDeviceDesktop
             Using key As RegistryKey = Registry.CurrentUser.OpenSubKey(PromptPath, False)
                 ' A missing key, a missing value or any failure counts as "not asked", so the
                 ' alert can still appear.
-                Return key IsNot Nothing AndAlso Convert.ToString(key.GetValue(SilaServicePaths.CompanyKey(database), "")) = Date.Today.ToString("yyyy-MM-dd")
+                Return key IsNot Nothing AndAlso Convert.ToString(key.GetValue(VelratoServicePaths.CompanyKey(database), "")) = Date.Today.ToString("yyyy-MM-dd")
             End Using
         Catch
             Return False
@@ -105,7 +105,7 @@ Friend NotInheritable Class SilaMainDeviceDesktop
             Using key As RegistryKey = Registry.CurrentUser.CreateSubKey(PromptPath)
                 ' Failures are ignored. The only effect is that the alert may show again the same
                 ' day.
-                key.SetValue(SilaServicePaths.CompanyKey(database), Date.Today.ToString("yyyy-MM-dd"), RegistryValueKind.String)
+                key.SetValue(VelratoServicePaths.CompanyKey(database), Date.Today.ToString("yyyy-MM-dd"), RegistryValueKind.String)
             End Using
         Catch
         End Try
@@ -173,7 +173,7 @@ Friend NotInheritable Class SilaMainDeviceDesktop
             End If
 
             If claim Is Nothing OrElse Not claim.TableReady OrElse Not systemAdministrator OrElse
-               Not SilaPrivateFeatures.IsEligible() Then Return
+               Not VelratoPrivateFeatures.IsEligible() Then Return
 
             Dim dbNow As Date = claim.DatabaseUtcNow
             Dim noOwner As Boolean = Not SilaMainDeviceClaimPolicy.HasOwner(claim)

@@ -96,7 +96,7 @@ Public NotInheritable Class SilaMainDevicePowerPolicy
     End Function
 
     Private Shared Function SnapshotPath() As String
-        Return Path.Combine(SilaServicePaths.StatusFolder, SnapshotFileName)
+        Return Path.Combine(VelratoServicePaths.StatusFolder, SnapshotFileName)
     End Function
 
     ''' <summary>
@@ -114,19 +114,19 @@ Public NotInheritable Class SilaMainDevicePowerPolicy
             ' A later call would read values already set to 0, so the first file is the only
             ' record of the earlier settings.
             If Not File.Exists(snapshotFile) Then
-                SilaServicePaths.WriteJson(snapshotFile, current)
+                VelratoServicePaths.WriteJson(snapshotFile, current)
             End If
             For Each argument As String In ApplyArgumentList()
                 ' Every argument runs even after a failure; failures show only in the log, not in
                 ' the return value.
                 Dim exitCode As Integer = RunApply(argument)
                 If exitCode <> 0 Then
-                    SilaServicePaths.WriteLog("service", "POWER_APPLY_FAILED " & argument & " exit=" & exitCode.ToString(CultureInfo.InvariantCulture))
+                    VelratoServicePaths.WriteLog("service", "POWER_APPLY_FAILED " & argument & " exit=" & exitCode.ToString(CultureInfo.InvariantCulture))
                 End If
             Next
             Return ""
         Catch exception As Exception
-            SilaServicePaths.WriteLog("service", "POWER_DISABLE_FAILED " & exception.GetType().Name)
+            VelratoServicePaths.WriteLog("service", "POWER_DISABLE_FAILED " & exception.GetType().Name)
             Return exception.GetType().Name
         End Try
     End Function
@@ -167,7 +167,7 @@ Public NotInheritable Class SilaMainDevicePowerPolicy
             Dim snapshotFile As String = SnapshotPath()
             ' Without a snapshot, no earlier settings were recorded.
             If Not File.Exists(snapshotFile) Then Return ""
-            Dim snapshot As SilaPowerSnapshot = SilaServicePaths.ReadJson(Of SilaPowerSnapshot)(snapshotFile)
+            Dim snapshot As SilaPowerSnapshot = VelratoServicePaths.ReadJson(Of SilaPowerSnapshot)(snapshotFile)
             If snapshot Is Nothing Then
                 Try
                     File.Delete(snapshotFile)
@@ -178,7 +178,7 @@ Public NotInheritable Class SilaMainDevicePowerPolicy
             For Each argument As String In RestoreArgumentList(snapshot)
                 Dim exitCode As Integer = RunApply(argument)
                 If exitCode <> 0 Then
-                    SilaServicePaths.WriteLog("service", "POWER_RESTORE_FAILED " & argument & " exit=" & exitCode.ToString(CultureInfo.InvariantCulture))
+                    VelratoServicePaths.WriteLog("service", "POWER_RESTORE_FAILED " & argument & " exit=" & exitCode.ToString(CultureInfo.InvariantCulture))
                 End If
             Next
             Try
@@ -189,7 +189,7 @@ Public NotInheritable Class SilaMainDevicePowerPolicy
             End Try
             Return ""
         Catch exception As Exception
-            SilaServicePaths.WriteLog("service", "POWER_RESTORE_FAILED " & exception.GetType().Name)
+            VelratoServicePaths.WriteLog("service", "POWER_RESTORE_FAILED " & exception.GetType().Name)
             Return exception.GetType().Name
         End Try
     End Function

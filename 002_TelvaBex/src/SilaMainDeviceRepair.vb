@@ -318,7 +318,7 @@ Friend NotInheritable Class SilaMainDeviceRepairHost
         End Try
     End Function
     Public Function RunWeb(progress As Action(Of String), token As System.Threading.CancellationToken) As SilaWebOneClickOutcome Implements ISilaMainDeviceRepairHost.RunWeb
-        Return SilaWebOneClick.Run(oneClick, "",
+        Return VelratoWebOneClick.Run(oneClick, "",
             Sub(o As SilaWebOneClickOutcome)
                 ' Only the newest step line of each outcome is passed on. An outcome with no
                 ' steps sends nothing.
@@ -328,7 +328,7 @@ Friend NotInheritable Class SilaMainDeviceRepairHost
             End Sub, token)
     End Function
     Public Function ReadWeb() As SilaWebOneClickOutcome Implements ISilaMainDeviceRepairHost.ReadWeb
-        Return SilaWebOneClick.ReadState(oneClick)
+        Return VelratoWebOneClick.ReadState(oneClick)
     End Function
     ''' <summary>ينشّط النفق ويعيد الرابط الموحد ("" إن غاب).</summary>
     Public Function KickTunnel() As String Implements ISilaMainDeviceRepairHost.KickTunnel

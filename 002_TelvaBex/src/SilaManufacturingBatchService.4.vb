@@ -98,7 +98,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
                     "WHERE l.FatoraID=@invoice AND l.DocumentType=@sheet AND l.Del=1 AND o.Del=0",
                     "@invoice", invoice, "@sheet", sheet)) > 0
             If isCommitted OrElse hasAuthority Then
-                SilaManufacturingDemandService.ValidateReservedSources(con, tx, invoice, sheet, hasAuthority)
+                VelratoManufacturingDemandService.ValidateReservedSources(con, tx, invoice, sheet, hasAuthority)
             End If
         End If
         ' A link's state follows its output: a deleted document or a deleted output marks the link

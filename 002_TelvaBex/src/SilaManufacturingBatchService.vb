@@ -147,7 +147,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
             Dim links = Query(con, tx, "SELECT * FROM dbo.TblManufacturingDemandLink WHERE FatoraID=@invoice AND DocumentType=@sheet AND Del=0 ORDER BY DemandLinkID",
                 "@invoice", invoice, "@sheet", sheet)
             For Each row As DataRow In links.Rows
-                result.DemandLinks.Add(New SilaManufacturingDemandLink With {
+                result.DemandLinks.Add(New VelratoManufacturingDemandLink With {
                     .DemandLinkID = Convert.ToInt64(N(row, "DemandLinkID", 0D)),
                     .SourceDocumentType = Convert.ToInt64(N(row, "SourceDocumentType", 0D)),
                     .SourceFatoraID = Convert.ToInt64(N(row, "SourceFatoraID", 0D)),

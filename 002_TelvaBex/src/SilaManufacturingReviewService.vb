@@ -260,7 +260,7 @@ Public NotInheritable Class SilaManufacturingReviewService
 
         Dim occurrence As Long
         Dim reminder As Long
-        Dim requester = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim requester = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         ' A request already saved for this revision is reused only when the target and reasons are
         ' the same. The stored requester is kept so later verification compares against it.
         If existing.Rows.Count = 1 Then
@@ -280,7 +280,7 @@ Public NotInheritable Class SilaManufacturingReviewService
                 "SELECT ID AS __SilaReviewOccurrenceID FROM @ids;",
                 "__SilaReviewOccurrenceID",
                 "@id", invoice, "@sheet", sheet, "@rev", revisionKey, "@codes", reasons, "@user", target,
-                "@actor", SilaWorkspaceAuthorizationService.CurrentUserNumber())
+                "@actor", VelratoWorkspaceAuthorizationService.CurrentUserNumber())
 
             ' The reminder is due at once: EventAt and FireAt are both now and LeadMinutes is 0.
             ' SourceStamp carries the revision, and the reading joins match only while it equals
@@ -293,7 +293,7 @@ Public NotInheritable Class SilaManufacturingReviewService
                 "__SilaReviewReminderID",
                 "@kind", ReminderKind, "@sheet", sheet, "@occurrence", occurrence, "@user", target,
                 "@title", "مذكرة تصنيع تحتاج مراجعة", "@text", "المسودة محفوظة ولم تُعتمد. افتح المصدر لمراجعة بيانات الكلفة أو ربطها التاريخي.",
-                "@action", ReminderAction, "@rev", revisionKey, "@actor", SilaWorkspaceAuthorizationService.CurrentUserNumber())
+                "@action", ReminderAction, "@rev", revisionKey, "@actor", VelratoWorkspaceAuthorizationService.CurrentUserNumber())
 
             Execute(con, tx, "UPDATE dbo.TblManufacturingReviewOccurrence SET ReminderID=@reminder WHERE OccurrenceID=@occurrence",
                     "@reminder", reminder, "@occurrence", occurrence)
@@ -320,7 +320,7 @@ Public NotInheritable Class SilaManufacturingReviewService
     ''' View permission. Header still throws for a deleted or unavailable draft.
     ''' </summary>
     Friend Shared Function ReadAuthorized(con As SqlConnection, tx As SqlTransaction, reminderId As Long, userNo As Long) As SilaManufacturingReviewSource
-        If userNo <= 0 OrElse userNo <> SilaWorkspaceAuthorizationService.CurrentUserNumber() Then Return Nothing
+        If userNo <= 0 OrElse userNo <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() Then Return Nothing
         AssertSource(con, tx)
         Dim table = Query(con, tx,
             "SELECT o.*,r.State AS __ReminderState " &
@@ -349,7 +349,7 @@ Public NotInheritable Class SilaManufacturingReviewService
     ''' draft must also still be pending and its fingerprint unchanged.
     ''' </summary>
     Friend Shared Sub VerifyRecordedWithin(con As SqlConnection, tx As SqlTransaction, item As SilaManufacturingReviewSource, actor As Long)
-        If actor <> SilaWorkspaceAuthorizationService.CurrentUserNumber() Then Throw New UnauthorizedAccessException("تغير المستخدم قبل تثبيت طلب المراجعة.")
+        If actor <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() Then Throw New UnauthorizedAccessException("تغير المستخدم قبل تثبيت طلب المراجعة.")
         AssertSource(con, tx)
         Dim table = Query(con, tx,
             "SELECT o.* FROM dbo.TblManufacturingReviewOccurrence o WITH(HOLDLOCK) JOIN dbo.TblReminder r WITH(HOLDLOCK) " &
@@ -397,7 +397,7 @@ Public NotInheritable Class SilaManufacturingReviewService
             Using con As New SqlConnection(cs)
                 con.Open()
                 Using tx = con.BeginTransaction(IsolationLevel.Serializable)
-                    Dim userNo = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+                    Dim userNo = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
                     ' At most 300 reminders are considered per call. Each one is authorized again
                     ' before it is shown.
                     Dim rows = Query(con, tx,
@@ -441,7 +441,7 @@ Public NotInheritable Class SilaManufacturingReviewService
         Using con As New SqlConnection(connectionString)
             con.Open()
             Using tx = con.BeginTransaction(IsolationLevel.Serializable)
-                Dim item = ReadAuthorized(con, tx, reminderId, SilaWorkspaceAuthorizationService.CurrentUserNumber())
+                Dim item = ReadAuthorized(con, tx, reminderId, VelratoWorkspaceAuthorizationService.CurrentUserNumber())
                 If item Is Nothing Then Throw New UnauthorizedAccessException("طلب المراجعة غير متاح للمستخدم الحالي.")
                 Dim beforeRevision = Revision(con, tx, item.FatoraID, item.SheetID)
 
@@ -453,9 +453,9 @@ Public NotInheritable Class SilaManufacturingReviewService
                         "WHERE OccurrenceID=@occurrence",
                         "@done", complete, "@occurrence", item.OccurrenceID)
                 If complete Then Execute(con, tx, "UPDATE dbo.TblReminder SET State=2 WHERE ReminderID=@id AND TargetUserNo=@user",
-                                         "@id", reminderId, "@user", SilaWorkspaceAuthorizationService.CurrentUserNumber())
+                                         "@id", reminderId, "@user", VelratoWorkspaceAuthorizationService.CurrentUserNumber())
 
-                Dim confirmed = ReadAuthorized(con, tx, reminderId, SilaWorkspaceAuthorizationService.CurrentUserNumber())
+                Dim confirmed = ReadAuthorized(con, tx, reminderId, VelratoWorkspaceAuthorizationService.CurrentUserNumber())
                 If confirmed Is Nothing Then Throw New UnauthorizedAccessException("تغير إذن المراجعة قبل تثبيت الإجراء.")
                 If confirmed.OccurrenceID <> item.OccurrenceID OrElse confirmed.ReminderID <> item.ReminderID OrElse
                    confirmed.FatoraID <> item.FatoraID OrElse confirmed.SheetID <> item.SheetID OrElse

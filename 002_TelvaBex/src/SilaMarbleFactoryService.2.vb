@@ -56,7 +56,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         If isThickness Then
             Return If(value >= 1D, value, value * 100D)
         End If
-        Return SilaSlabAreaLogic.ToMeters(value) * 100D
+        Return VelratoSlabAreaLogic.ToMeters(value) * 100D
     End Function
 
     ''' <summary>
@@ -264,7 +264,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
                     "WHERE IDNumber=@line AND FatoraID=@invoice " &
                     "AND DocumentType=@sheet",
                     "@group", draft.GroupID,
-                    "@unitName", SilaMarbleMath.UnitName(operation.SalesUnit),
+                    "@unitName", VelratoMarbleMath.UnitName(operation.SalesUnit),
                     "@line", serviceLine,
                     "@invoice", draft.FatoraID,
                     "@sheet", draft.SheetID)
@@ -374,7 +374,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         If draft.MaterialLineID IsNot Nothing AndAlso
            draft.MaterialLineID.Value > 0L Then
             Execute(con, tx,
-                    SilaDocumentLineOrder.PlaceChildrenAfterParentSql(
+                    VelratoDocumentLineOrder.PlaceChildrenAfterParentSql(
                         draft.FatoraID,
                         draft.SheetID,
                         draft.MaterialLineID.Value,
@@ -652,7 +652,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
                 "باركود اللوح المصدر لا يخص صنف الخام.")
         End If
 
-        Dim quantity As Decimal = Quantity3(SilaMarbleMath.Area(
+        Dim quantity As Decimal = Quantity3(VelratoMarbleMath.Area(
             group.LengthCm, group.WidthCm, group.PieceCount))
         ' Only units with coefficient 1 qualify. The first choice is a unit whose name,
         ' lower-cased and trimmed with spaces and non-breaking spaces removed, is one of the

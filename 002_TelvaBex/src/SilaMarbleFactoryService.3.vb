@@ -5,7 +5,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
 
     Private Function SaveServiceInvoiceLine(con As SqlConnection, tx As SqlTransaction,
         header As DataRow, group As VelratoMarbleGroupDraft, operation As VelratoMarbleOperationDraft) As Long
-        Dim quantity = Quantity3(SilaMarbleMath.Quantity(operation.SalesUnit, group, operation.Edges, operation.ManualSalesQuantity))
+        Dim quantity = Quantity3(VelratoMarbleMath.Quantity(operation.SalesUnit, group, operation.Edges, operation.ManualSalesQuantity))
         If quantity <= 0D Then Throw New ArgumentException("حدد الحواف أو أدخل كمية المصنعية.")
         Dim existing As DataRow = Nothing
         Dim serviceChanged = False
@@ -105,7 +105,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         Dim baseKey = viewKey.Substring(0, viewKey.LastIndexOf("."c))
         ' Without All scope, the user may act only on invoices they saved, unless FatoraType is 2.
         If SilaPermissionEvaluator.DataScope(baseKey) <> SilaPermissionDataScope.All AndAlso
-           N(header, "SaveUser") <> New Decimal(SilaWorkspaceAuthorizationService.CurrentUserNumber()) AndAlso
+           N(header, "SaveUser") <> New Decimal(VelratoWorkspaceAuthorizationService.CurrentUserNumber()) AndAlso
            N(header, "FatoraType") <> New Decimal(2L) Then
             Throw New UnauthorizedAccessException("هذه الفاتورة خارج نطاق مستنداتك المسموح.")
         End If
@@ -172,11 +172,11 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
 
     Private Sub SaveOperationRecord(con As SqlConnection, tx As SqlTransaction,
         group As VelratoMarbleGroupDraft, operation As VelratoMarbleOperationDraft, lineID As Long, existing As Boolean, Optional category As String = Nothing)
-        Dim quantity = Quantity3(SilaMarbleMath.Quantity(operation.SalesUnit, group, operation.Edges, operation.ManualSalesQuantity))
+        Dim quantity = Quantity3(VelratoMarbleMath.Quantity(operation.SalesUnit, group, operation.Edges, operation.ManualSalesQuantity))
         ' No wage quantity is kept for percentage wages or a zero rate. Otherwise it is rounded to
         ' 6 places.
         Dim wageQuantity = If(operation.WageKind = SilaMarbleRateKind.Percent OrElse operation.WageRate = 0D, 0D,
-            Decimal.Round(SilaMarbleMath.Quantity(operation.WageUnit, group, operation.Edges, operation.ManualWageQuantity), 6, MidpointRounding.AwayFromZero))
+            Decimal.Round(VelratoMarbleMath.Quantity(operation.WageUnit, group, operation.Edges, operation.ManualWageQuantity), 6, MidpointRounding.AwayFromZero))
         ' A positive per-unit wage needs a positive wage quantity from either edges or a manual
         ' entry.
         If operation.WageKind = SilaMarbleRateKind.PerUnit AndAlso operation.WageRate > 0D AndAlso wageQuantity <= 0D Then
@@ -224,7 +224,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
            group.Operations Is Nothing Then
             Throw New ArgumentException("مجموعة المقاسات غير صحيحة.")
         End If
-        SilaMarbleMath.ValidateGroupDimensions(group)
+        VelratoMarbleMath.ValidateGroupDimensions(group)
         If group.ThicknessCm < 0D OrElse group.ThicknessCm > 100000D OrElse group.SourceBarcodeID < 0 OrElse
            (group.ParcelReference IsNot Nothing AndAlso group.ParcelReference.Length > 300) Then
             Throw New ArgumentException("سمك الخام أو الطرد غير صالح.")
@@ -283,7 +283,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         _contextGuard.Invoke()
         ' The user number captured at construction must still be the current one. A user switch
         ' invalidates the service.
-        If _actorID <> SilaWorkspaceAuthorizationService.CurrentUserNumber() Then
+        If _actorID <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() Then
             Throw New UnauthorizedAccessException("تغير المستخدم؛ أعد فتح مصنعيات الرخام.")
         End If
     End Sub

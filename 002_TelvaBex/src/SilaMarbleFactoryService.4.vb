@@ -165,7 +165,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
             If selectedGroups.Contains(sourceGroupID) AndAlso Not group.IsNull("MaterialLineID") Then
                 ' Moves the lines of each copied group so they sit after their material line on
                 ' the target invoice.
-                orderSql.Append(SilaDocumentLineOrder.PlaceChildrenAfterParentSql(targetInvoice, targetSheet, lineValues(L(group, "MaterialLineID")), "b.MarbleGroupID=CONVERT(uniqueidentifier,'" & groupIDs(sourceGroupID).ToString("D") & "')"))
+                orderSql.Append(VelratoDocumentLineOrder.PlaceChildrenAfterParentSql(targetInvoice, targetSheet, lineValues(L(group, "MaterialLineID")), "b.MarbleGroupID=CONVERT(uniqueidentifier,'" & groupIDs(sourceGroupID).ToString("D") & "')"))
             End If
         Next
         If orderSql.Length > 0 Then Execute(con, tx, orderSql.ToString())

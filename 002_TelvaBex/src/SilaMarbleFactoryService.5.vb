@@ -67,7 +67,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
             Dim net = (N(row, "SalesBase") - N(row, "DiscountBase")) / rate : Dim wageType = CType(Convert.ToInt32(N(row, "WageKind")), SilaMarbleRateKind)
             ' Each line amount is checked against the rate as well, so its base equivalent also
             ' stays within range.
-            Dim amount = SilaMarbleMath.CalculateWageAmounts(wageType, N(row, "WageRate"), N(row, "WageQuantity"), net, rate, polarity) : Dim currencyAmount = amount.CurrencyAmount : ValidateJournalMoney(currencyAmount, rate) : Dim baseAmount = amount.BaseAmount
+            Dim amount = VelratoMarbleMath.CalculateWageAmounts(wageType, N(row, "WageRate"), N(row, "WageQuantity"), net, rate, polarity) : Dim currencyAmount = amount.CurrencyAmount : ValidateJournalMoney(currencyAmount, rate) : Dim baseAmount = amount.BaseAmount
             If Not accruals.ContainsKey(worker) Then accruals.Add(worker, 0D) : costs.Add(worker, 0D)
             accruals(worker) += currencyAmount : costs(worker) += baseAmount : totalCurrency += currencyAmount : totalBase += baseAmount : row("NetServiceCurrency") = net : row("WageCurrency") = currencyAmount : row("WageBase") = baseAmount
         Next
@@ -157,7 +157,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
     End Sub
 
     Private Shared Function ReadAccrualOperations(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long) As DataTable
-        Return Query(con, tx, "SELECT o.*,g.LengthCm,g.WidthCm,g.PieceCount,g.Version,h.FatoraKmia AS ActualQuantity,h.CurrSar AS ActualPrice,h.[Sum] AS ActualSum,h.ItemID AS ActualItemID,h.CurrID AS ActualCurrencyID,h.CurrSarf AS ActualExchangeRate,h.ItemCost AS ActualItemCost,allocation.SalesBase,allocation.DiscountBase FROM dbo.TblMarbleOperation o WITH(UPDLOCK,HOLDLOCK) JOIN dbo.TblMarbleGroup g WITH(HOLDLOCK) ON g.GroupID=o.GroupID AND g.FatoraID=o.FatoraID AND g.DocumentType=o.DocumentType AND g.Del=0 JOIN dbo.TblFatora f ON f.FatoraID=o.FatoraID AND f.DocumentType=o.DocumentType JOIN dbo.TblFatoraHaraka h WITH(HOLDLOCK) ON h.IDNumber=o.InvoiceLineID AND h.FatoraID=o.FatoraID AND h.DocumentType=o.DocumentType AND ISNULL(h.HideRow,0)<>1 " & SilaInvoiceProfitCalculationService.BuildLineAllocationApply("f", "h", "allocation") & " WHERE o.FatoraID=@invoice AND o.DocumentType=@sheet AND o.Del=0 ORDER BY o.InvoiceLineID", "@invoice", invoice, "@sheet", sheet)
+        Return Query(con, tx, "SELECT o.*,g.LengthCm,g.WidthCm,g.PieceCount,g.Version,h.FatoraKmia AS ActualQuantity,h.CurrSar AS ActualPrice,h.[Sum] AS ActualSum,h.ItemID AS ActualItemID,h.CurrID AS ActualCurrencyID,h.CurrSarf AS ActualExchangeRate,h.ItemCost AS ActualItemCost,allocation.SalesBase,allocation.DiscountBase FROM dbo.TblMarbleOperation o WITH(UPDLOCK,HOLDLOCK) JOIN dbo.TblMarbleGroup g WITH(HOLDLOCK) ON g.GroupID=o.GroupID AND g.FatoraID=o.FatoraID AND g.DocumentType=o.DocumentType AND g.Del=0 JOIN dbo.TblFatora f ON f.FatoraID=o.FatoraID AND f.DocumentType=o.DocumentType JOIN dbo.TblFatoraHaraka h WITH(HOLDLOCK) ON h.IDNumber=o.InvoiceLineID AND h.FatoraID=o.FatoraID AND h.DocumentType=o.DocumentType AND ISNULL(h.HideRow,0)<>1 " & VelratoInvoiceProfitCalculationService.BuildLineAllocationApply("f", "h", "allocation") & " WHERE o.FatoraID=@invoice AND o.DocumentType=@sheet AND o.Del=0 ORDER BY o.InvoiceLineID", "@invoice", invoice, "@sheet", sheet)
     End Function
     Private Shared Sub ValidatePersistedOperation(row As DataRow)
         ' A service line must still match its invoice line: zero item cost, same item, quantity
@@ -177,7 +177,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         If String.IsNullOrWhiteSpace(tableName) OrElse tableName.Any(Function(ch) Not Char.IsLetterOrDigit(ch) AndAlso ch <> "_"c) Then Throw New InvalidOperationException("جدول تسلسل دفتر القيد غير صالح.")
         If Scalar(con, tx, "SELECT OBJECT_ID(@table,N'U')", "@table", "dbo." & tableName) Is DBNull.Value Then Throw New InvalidOperationException("جدول تسلسل دفتر القيد غير موجود؛ جهز الدفتر من مساره الحالي.")
         ' The new identity of the book's sequence table becomes the journal document number.
-        Return CLng(Scalar(con, tx, "INSERT dbo.[" & tableName & "](SaveUser) VALUES(@user); SELECT CONVERT(bigint,SCOPE_IDENTITY());", "@user", SilaWorkspaceAuthorizationService.CurrentUserNumber()))
+        Return CLng(Scalar(con, tx, "INSERT dbo.[" & tableName & "](SaveUser) VALUES(@user); SELECT CONVERT(bigint,SCOPE_IDENTITY());", "@user", VelratoWorkspaceAuthorizationService.CurrentUserNumber()))
     End Function
     Private Shared Sub ValidateAccount(con As SqlConnection, tx As SqlTransaction, treeID As Long)
         ' Only a live leaf account with no live children may take lines.

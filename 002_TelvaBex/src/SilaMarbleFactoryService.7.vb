@@ -54,7 +54,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
                 Dim parameters As SqlParameter() = New SqlParameter() {New SqlParameter("@worker", SqlDbType.BigInt) With {.Value = workerID},
                     New SqlParameter("@from", SqlDbType.DateTime2) With {.Value = fromDate.Date},
                     New SqlParameter("@until", SqlDbType.DateTime2) With {.Value = toDate.Date.AddDays(1)}}
-                rows = SilaReadOnlyDataLoader.ExecuteDataTable(sql, parameters, 60)
+                rows = VelratoReadOnlyDataLoader.ExecuteDataTable(sql, parameters, 60)
                 Using visible = Query(con, Nothing, sql, "@worker", workerID, "@from", fromDate.Date, "@until", toDate.Date.AddDays(1))
                     SilaClassifiedStatementRows.AppendHiddenDifference(rows, visible,
                         {"NetServiceAmount", "WageAmount", "CurrencyWageAmount"}, "ServiceName")
@@ -67,13 +67,13 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
             rows.Columns.Add("WageRateText", GetType(String))
             rows.Columns.Add("StatusText", GetType(String))
             For Each row As DataRow In rows.Rows
-                row("EdgesText") = SilaMarbleMath.EdgeCodes(CType(Convert.ToInt32(N(row, "Edges")), SilaMarbleEdges))
+                row("EdgesText") = VelratoMarbleMath.EdgeCodes(CType(Convert.ToInt32(N(row, "Edges")), SilaMarbleEdges))
                 ' This picks the same unit as the SQL Quantity expression: the sales unit when
                 ' WageKind is 1, otherwise the wage unit.
                 Dim unitColumn As String = If(N(row, "WageKind") = 1D, "SalesUnit", "WageUnit")
                 ' Day-wage rows always show the day unit and do not look up their WageUnit value.
-                row("UnitName") = If(N(row, "SourceKind") = 1D, "يومية", SilaMarbleMath.UnitName(CType(Convert.ToInt32(N(row, unitColumn)), SilaMarbleUnit)))
-                row("WageRateText") = SilaMarbleMath.RateText(CType(Convert.ToInt32(N(row, "WageKind")), SilaMarbleRateKind), N(row, "WageRate"))
+                row("UnitName") = If(N(row, "SourceKind") = 1D, "يومية", VelratoMarbleMath.UnitName(CType(Convert.ToInt32(N(row, unitColumn)), SilaMarbleUnit)))
+                row("WageRateText") = VelratoMarbleMath.RateText(CType(Convert.ToInt32(N(row, "WageKind")), SilaMarbleRateKind), N(row, "WageRate"))
                 ' Every row is approved, because the query already drops deleted and waiting
                 ' documents.
                 row("StatusText") = "معتمد"
@@ -235,7 +235,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
            draft.DayRate <= 0D OrElse draft.DayRate >= 1000000000000D OrElse draft.DayRate <> Decimal.Round(draft.DayRate, 6) OrElse
            If(draft.Note, String.Empty).Length > 1000 OrElse draft.WorkDate.Date < New Date(1753, 1, 1) Then Throw New ArgumentException("بيانات اليومية غير صحيحة.")
         If draft.DocumentClassification <> -1 Then
-            Dim classificationError As String = SilaDocumentClassificationFamilies.Validate(
+            Dim classificationError As String = VelratoDocumentClassificationFamilies.Validate(
                 draft.DocumentClassification)
             If classificationError <> String.Empty Then
                 Throw New UnauthorizedAccessException(classificationError)
@@ -294,7 +294,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         ' number. The header is inserted as approved (DocumentWait 0).
         Dim qaid As Long = CType(Scalar(con, tx, "INSERT dbo.TblQaidNo(DocumentType,DocumentID,DocumentDate,DocumentNo,QaidNote,DocumentWait,SaveUser,SaveDate,SaveTime,Del,QaidDon,ShiftID) VALUES(@book,@document,@date,@no,@note,0,@user,CONVERT(date,GETDATE()),CONVERT(time,GETDATE()),0,0,0); SELECT CONVERT(bigint,SCOPE_IDENTITY());", "@book", sheet, "@document", document, "@date", draft.WorkDate.Date, "@no", If(String.IsNullOrWhiteSpace(carriedNo), document.ToString(CultureInfo.InvariantCulture), carriedNo.Trim()), "@note", note, "@user", actorID), Long)
         If draft.DocumentClassification > 0 Then
-            Execute(con, tx, SilaDocumentClassificationFamilies.JournalLevelSql(
+            Execute(con, tx, VelratoDocumentClassificationFamilies.JournalLevelSql(
                 qaid, draft.DocumentClassification))
         End If
         ' Two lines of the same total at rate 1 in the base currency, one flagged True on the

@@ -40,7 +40,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
             "JOIN dbo.TblFatora f ON f.FatoraID=c.FatoraID AND f.DocumentType=c.DocumentType " &
             "JOIN dbo.TblFatoraHaraka h WITH(HOLDLOCK) ON h.IDNumber=c.MaterialLineID AND " &
             "h.FatoraID=c.FatoraID AND h.DocumentType=c.DocumentType AND " &
-            "ISNULL(h.HideRow,0)<>1 " & SilaInvoiceProfitCalculationService.BuildLineAllocationApply(
+            "ISNULL(h.HideRow,0)<>1 " & VelratoInvoiceProfitCalculationService.BuildLineAllocationApply(
                 "f", "h", "allocation") & " WHERE c.FatoraID=@invoice AND " &
             "c.DocumentType=@sheet AND c.Del=0 ORDER BY c.MaterialLineID",
             "@invoice", invoice, "@sheet", sheet)
@@ -161,7 +161,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
                                 CutQuantityByUnit(wageUnit, edges, manualQuantity,
                                                   lengthCm, widthCm, pieceCount,
                                                   actualArea)))
-        Return SilaMarbleMath.CalculateWageAmounts(kind, rate, quantity,
+        Return VelratoMarbleMath.CalculateWageAmounts(kind, rate, quantity,
                                                    netCurrency, exchangeRate, sign)
     End Function
 
@@ -183,7 +183,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
                 ' Missing dimensions give 0 rather than an error. Piece count is required only for
                 ' edge length.
                 Return If(lengthCm <= 0D OrElse widthCm <= 0D OrElse pieceCount <= 0D, 0D,
-                    SilaMarbleMath.EdgeLength(lengthCm, widthCm, pieceCount, edges))
+                    VelratoMarbleMath.EdgeLength(lengthCm, widthCm, pieceCount, edges))
             Case SilaMarbleUnit.Piece
                 Return If(lengthCm <= 0D OrElse widthCm <= 0D, 0D, pieceCount)
             Case SilaMarbleUnit.Operation
@@ -199,7 +199,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         ' Area is 0 unless length, width and piece count are all positive.
         Dim area As Decimal = If(group.LengthCm > 0 AndAlso group.WidthCm > 0 AndAlso
             group.PieceCount > 0,
-            SilaMarbleMath.Area(group.LengthCm, group.WidthCm, group.PieceCount), 0D)
+            VelratoMarbleMath.Area(group.LengthCm, group.WidthCm, group.PieceCount), 0D)
         ' When the unit columns are missing, the estimate falls back to area, as the accrual read
         ' does.
         If cut.WageKind = SilaMarbleRateKind.Percent OrElse Not unitReady Then Return area
@@ -269,7 +269,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         ' matches, ItemNisbaID stays NULL.
         For Each row As DataRow In ReadCutRules(con, tx, materialItem).Rows
             If L(row, "TreeID") <> technician OrElse
-                Not SilaMarbleMath.ParseRate(T(row, "ItemNisbaQema"), parsedKind, parsedRate) OrElse
+                Not VelratoMarbleMath.ParseRate(T(row, "ItemNisbaQema"), parsedKind, parsedRate) OrElse
                 parsedKind <> kind OrElse parsedRate <> rate Then Continue For
             rule = L(row, "IDNumber") : Exit For
         Next
@@ -278,7 +278,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
             CultureInfo.InvariantCulture)
         Dim unitReady As Boolean = CutUnitSchemaReady(con, tx)
         Dim squareMetres As Decimal = If(lengthCm > 0D AndAlso widthCm > 0D,
-            SilaMarbleMath.Area(lengthCm, widthCm, pieceCount), 0D)
+            VelratoMarbleMath.Area(lengthCm, widthCm, pieceCount), 0D)
         Dim quantity As Decimal = Quantity3(If(unitReady AndAlso
             kind <> SilaMarbleRateKind.Percent,
             CutQuantityByUnit(wageUnit, edges, manualQuantity, lengthCm, widthCm,
@@ -370,8 +370,8 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
     Private Shared Function NormalizeSketch(markupJson As String, ByRef stored As String) As Boolean
         stored = Nothing
         If String.IsNullOrWhiteSpace(markupJson) Then Return True
-        Dim markup As SilaMarbleSketchMarkup = Nothing
-        If Not SilaMarbleSketchMarkup.TryParse(markupJson, markup) Then Return False
+        Dim markup As VelratoMarbleSketchMarkup = Nothing
+        If Not VelratoMarbleSketchMarkup.TryParse(markupJson, markup) Then Return False
         stored = markup.Serialize()
         Return True
     End Function

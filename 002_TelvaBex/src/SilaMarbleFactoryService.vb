@@ -203,7 +203,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
             Dim groupID As Guid = CType(tb.Rows(0)("GroupID"), Guid)
             ' The LEFT JOIN keeps operations whose invoice line row is gone. InvoiceLineID
             ' breaks ties in the document order.
-            Dim ops = Query(c, Nothing, "SELECT o.* FROM dbo.TblMarbleOperation o LEFT JOIN dbo.TblFatoraHaraka h ON h.IDNumber=o.InvoiceLineID AND h.FatoraID=o.FatoraID AND h.DocumentType=o.DocumentType WHERE o.GroupID=@group AND o.FatoraID=@invoice AND o.DocumentType=@sheet AND o.Del=0 ORDER BY " & SilaDocumentLineOrder.OrderSql(c, Nothing, True, "h") & ",o.InvoiceLineID",
+            Dim ops = Query(c, Nothing, "SELECT o.* FROM dbo.TblMarbleOperation o LEFT JOIN dbo.TblFatoraHaraka h ON h.IDNumber=o.InvoiceLineID AND h.FatoraID=o.FatoraID AND h.DocumentType=o.DocumentType WHERE o.GroupID=@group AND o.FatoraID=@invoice AND o.DocumentType=@sheet AND o.Del=0 ORDER BY " & VelratoDocumentLineOrder.OrderSql(c, Nothing, True, "h") & ",o.InvoiceLineID",
                 "@group", groupID, "@invoice", invoice, "@sheet", sheet)
             Dim result = MapGroupRow(tb.Rows(0), invoice, sheet, ops)
             ' Cut wages are read only when the schema columns exist.
@@ -242,7 +242,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
                     "SELECT o.* FROM dbo.TblMarbleOperation o LEFT JOIN dbo.TblFatoraHaraka h ON h.IDNumber=o.InvoiceLineID AND h.FatoraID=o.FatoraID AND h.DocumentType=o.DocumentType " &
                     "WHERE o.FatoraID=@invoice AND o.DocumentType=@sheet AND o.Del=0 AND o.GroupID IN (SELECT g2.GroupID FROM dbo.TblMarbleGroup g2 " &
                     "WHERE g2.FatoraID=@invoice AND g2.DocumentType=@sheet AND g2.Del=0 AND g2.MaterialLineID IN (" & inList & ")) " &
-                    "ORDER BY o.GroupID," & SilaDocumentLineOrder.OrderSql(c, Nothing, True, "h") & ",o.InvoiceLineID;", args.ToArray())
+                    "ORDER BY o.GroupID," & VelratoDocumentLineOrder.OrderSql(c, Nothing, True, "h") & ",o.InvoiceLineID;", args.ToArray())
                     Using adapter As New SqlDataAdapter(cmd) : adapter.Fill(ds) : End Using
                 End Using
                 ' A missing result set is read as empty, giving an empty result instead of an

@@ -262,7 +262,7 @@ Public NotInheritable Class SilaMarbleReportProjection
         Dim key As String = length.ToString(Globalization.CultureInfo.InvariantCulture) & "|" & width.ToString(Globalization.CultureInfo.InvariantCulture) & "|" & count.ToString(Globalization.CultureInfo.InvariantCulture) & "|" & edgeMask.ToString(Globalization.CultureInfo.InvariantCulture) & "|" & If(markupJson, String.Empty)
         Dim picture As Byte() = Nothing
         If Not cache.TryGetValue(key, picture) Then
-            picture = SilaMarbleSketchRenderer.RenderPng(SketchPicturePixelWidth, SketchPicturePixelHeight, length, width, count, CType(edgeMask, SilaMarbleEdges), Nothing, markupJson)
+            picture = VelratoMarbleSketchRenderer.RenderPng(SketchPicturePixelWidth, SketchPicturePixelHeight, length, width, count, CType(edgeMask, SilaMarbleEdges), Nothing, markupJson)
             cache(key) = picture
         End If
         Return picture
@@ -270,9 +270,9 @@ Public NotInheritable Class SilaMarbleReportProjection
 
     Public Shared Function SketchNotesText(markupJson As String) As String
         If String.IsNullOrWhiteSpace(markupJson) Then Return String.Empty
-        Dim markup As SilaMarbleSketchMarkup = Nothing
+        Dim markup As VelratoMarbleSketchMarkup = Nothing
         ' Unparsable markup yields no notes rather than an error.
-        If Not SilaMarbleSketchMarkup.TryParse(markupJson, markup) OrElse markup Is Nothing Then Return String.Empty
+        If Not VelratoMarbleSketchMarkup.TryParse(markupJson, markup) OrElse markup Is Nothing Then Return String.Empty
         ' ما يُحمَل إلى الجدول هو نصوص الملاحظات المكتوبة فقط، مرقّمة تسلسلياً.
         Return String.Join(Environment.NewLine, markup.TypedNoteTexts().Select(Function(text, index) NoteLine(index + 1, text)))
     End Function

@@ -41,15 +41,15 @@ Friend NotInheritable Class SilaMarbleTools
     Friend Shared Function AllowSettingsManagement() As Boolean
         ' A negative user number means no signed-in user, so management is denied without
         ' consulting permissions.
-        If SilaWorkspaceAuthorizationService.CurrentUserNumber < 0 Then Return False
+        If VelratoWorkspaceAuthorizationService.CurrentUserNumber < 0 Then Return False
         Return SilaPermissionEvaluator.EvaluateLegacyPermission("BarSetting", True).ExecuteAllowed
     End Function
 
     Friend Shared Function CaptureContext(owner As Form, lifetime As CancellationTokenSource) As MarbleToolContext
         Dim context As New MarbleToolContext With {
                 .Connection = OBJ.SQLconn.ConnectionString,
-                .Actor = SilaWorkspaceAuthorizationService.CurrentUserNumber(),
-                .Scope = SilaWorkspaceAuthorizationService.CurrentScopeIdentity(),
+                .Actor = VelratoWorkspaceAuthorizationService.CurrentUserNumber(),
+                .Scope = VelratoWorkspaceAuthorizationService.CurrentScopeIdentity(),
                 .BaseCurrencyID = CLng(SysCurrID), .BaseCurrencyName = Convert.ToString(SysCurrName), .Owner = owner, .Lifetime = lifetime}
         ' Checked at capture so an owner that is already closing, or a cancelled lifetime,
         ' fails before any service is built.
@@ -67,7 +67,7 @@ Friend NotInheritable Class SilaMarbleTools
         ' The context is a snapshot taken when the screen opened. Any later change of
         ' connection, base currency, user or scope invalidates it, and callers surface that
         ' UnauthorizedAccessException to the user.
-        If Not String.Equals(context.Connection, OBJ.SQLconn.ConnectionString, StringComparison.Ordinal) OrElse context.BaseCurrencyID <> CLng(SysCurrID) OrElse context.Actor <> SilaWorkspaceAuthorizationService.CurrentUserNumber() OrElse Not String.Equals(context.Scope, SilaWorkspaceAuthorizationService.CurrentScopeIdentity(), StringComparison.Ordinal) Then Throw New UnauthorizedAccessException("تغيرت الشركة أو صلاحيات الجلسة؛ افتح مصنعيات الرخام من جديد.")
+        If Not String.Equals(context.Connection, OBJ.SQLconn.ConnectionString, StringComparison.Ordinal) OrElse context.BaseCurrencyID <> CLng(SysCurrID) OrElse context.Actor <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() OrElse Not String.Equals(context.Scope, VelratoWorkspaceAuthorizationService.CurrentScopeIdentity(), StringComparison.Ordinal) Then Throw New UnauthorizedAccessException("تغيرت الشركة أو صلاحيات الجلسة؛ افتح مصنعيات الرخام من جديد.")
     End Sub
 
     Friend Shared Sub RequireCatalogPermission(context As MarbleToolContext)
@@ -104,7 +104,7 @@ Friend NotInheritable Class SilaMarbleTools
         Dim table As DataTable = Await Task.Run(Function()
                                                     token.ThrowIfCancellationRequested()
                                                     AssertContext(context)
-                                                    Return SilaReadOnlyDataLoader.ExecuteDataTableWithConnection(sql, 30, context.Connection, parameters)
+                                                    Return VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection(sql, 30, context.Connection, parameters)
                                                 End Function, token)
         ' If the check after the read fails, the table is disposed before rethrowing so the
         ' caller never receives or leaks it.
@@ -157,7 +157,7 @@ Friend NotInheritable Class SilaMarbleTools
         SilaMarbleCatalogCache.Invalidate(context.Connection) : AssertContext(context)
         ' Service saves also clear the session read cache. Rate saves do not, and
         ' FinishCatalogSessionAsync clears it only when a price was written.
-        SilaReadOnlyDataLoader.ClearSessionCache()
+        VelratoReadOnlyDataLoader.ClearSessionCache()
         Await RefreshRuntimeAsync(context)
         Return Await LoadAdminCatalogAsync(context, token)
     End Function
@@ -243,7 +243,7 @@ Friend NotInheritable Class SilaMarbleTools
     Friend Shared Async Function FinishCatalogSessionAsync(context As MarbleToolContext, priceWritten As Boolean) As Task
         SilaMarbleCatalogCache.Invalidate(context.Connection)
         AssertContext(context)
-        If priceWritten Then SilaReadOnlyDataLoader.ClearSessionCache()
+        If priceWritten Then VelratoReadOnlyDataLoader.ClearSessionCache()
         Await RefreshRuntimeAsync(context)
     End Function
 
@@ -351,12 +351,12 @@ Friend NotInheritable Class SilaMarbleTools
             RequireWagePermission(context)
             ' A missing table prints nothing and raises no message.
             If table Is Nothing OrElse owner.IsDisposed Then Return
-            Dim header As New SilaMarbleWorkerStatementHeader With {
+            Dim header As New VelratoMarbleWorkerStatementHeader With {
                 .TechnicianName = technicianName,
                 .FromDate = fromDate.Date, .ToDate = toDate.Date, .BaseCurrencyName = context.BaseCurrencyName, .UserName = Convert.ToString(UserCaption)
             }
-            Using branch = SilaBranchInfoProvider.ReadInfoCaptured(0, context.Connection)
-                If branch IsNot Nothing AndAlso branch.Rows.Count > 0 Then SilaMarbleReportBrand.ApplyCompanyInfo(header, branch.Rows(0))
+            Using branch = VelratoBranchInfoProvider.ReadInfoCaptured(0, context.Connection)
+                If branch IsNot Nothing AndAlso branch.Rows.Count > 0 Then VelratoMarbleReportBrand.ApplyCompanyInfo(header, branch.Rows(0))
             End Using
             Using report As New RptMarbleWorkerStatement
                 Using viewer As New FrmReport

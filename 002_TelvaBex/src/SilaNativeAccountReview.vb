@@ -28,7 +28,7 @@ Friend NotInheritable Class SilaNativeAccountReview
 
         Dim source As SilaWebPrints.ReportResult
         Using SilaReportStudioService.EnterActor(context)
-            If Not context.ReportAllowed("BarTreeMelsavel") OrElse Not SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then
+            If Not context.ReportAllowed("BarTreeMelsavel") OrElse Not VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then
                 Throw New UnauthorizedAccessException("تقرير الحسابات غير متاح لهذا المستخدم.")
             End If
             cancellation.ThrowIfCancellationRequested()
@@ -97,7 +97,7 @@ Friend NotInheritable Class SilaNativeInventoryReview
         Dim report As DataTable
         Using SilaReportStudioService.EnterActor(context)
             SilaReportStudioService.Demand(context)
-            If Not context.ReportAllowed("BarMakhzonHaraka") OrElse Not SilaModuleAccessService.ScopeAvailable("Inventory") Then
+            If Not context.ReportAllowed("BarMakhzonHaraka") OrElse Not VelratoModuleAccessService.ScopeAvailable("Inventory") Then
                 Throw New UnauthorizedAccessException("تقرير حركة المخزون غير متاح لهذا المستخدم.")
             End If
 

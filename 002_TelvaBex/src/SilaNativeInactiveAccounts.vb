@@ -16,7 +16,7 @@ Friend NotInheritable Class SilaNativeInactiveAccounts
         Dim result As DataTable
         Using SilaReportStudioService.EnterActor(context)
             SilaReportStudioService.Demand(context)
-            If Not context.ReportAllowed("BarTreeMelsavel") OrElse Not SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then
+            If Not context.ReportAllowed("BarTreeMelsavel") OrElse Not VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then
                 Throw New UnauthorizedAccessException("تقرير الحسابات غير متاح لهذا المستخدم.")
             End If
             cost = SilaReportStudioDimensionValidation.ResolveCost(context, cost)

@@ -22,7 +22,7 @@ Friend NotInheritable Class SilaNativeSalesAccountComparison
             SilaReportStudioService.Demand(context)
             If Not context.ReportAllowed("BarFatoraHaraka") OrElse
                Not context.ReportAllowed("BarQaidHaraka") OrElse
-               Not SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then Throw New UnauthorizedAccessException(
+               Not VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then Throw New UnauthorizedAccessException(
                 "مقارنة فواتير المبيعات مع الحساب غير متاحة لهذا المستخدم.")
             ' A cost-center-locked user may pass 0 or their own center. Zero is replaced by the
             ' locked center, so such a user is always filtered.

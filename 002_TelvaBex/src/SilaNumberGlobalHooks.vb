@@ -84,9 +84,9 @@ Public NotInheritable Class SilaNumberGlobalHooks
         If String.IsNullOrWhiteSpace(source) Then Return
         ' Branch databases take the asynchronous path, so the format capture never blocks the UI
         ' thread. All other databases capture synchronously below.
-        If SilaBranchProfileStore.HasAny() AndAlso
-           (SilaConnectionSettings.LocalCopyActive OrElse
-            SilaBranchProfileStore.TryLoad(New SqlConnectionStringBuilder(source).InitialCatalog) IsNot Nothing) Then
+        If VelratoBranchProfileStore.HasAny() AndAlso
+           (VelratoConnectionSettings.LocalCopyActive OrElse
+            VelratoBranchProfileStore.TryLoad(New SqlConnectionStringBuilder(source).InitialCatalog) IsNot Nothing) Then
             ScanBranchForms(source)
             Return
         End If

@@ -257,7 +257,7 @@ Public NotInheritable Class SilaOfflineAnswersFile
       result.Serial = serial
       result.SettledThroughSeq = settled
       result.Count = count
-    Catch ex As Exception When TypeOf ex Is SilaOfflineCryptoException OrElse
+    Catch ex As Exception When TypeOf ex Is VelratoOfflineCryptoException OrElse
                                TypeOf ex Is InvalidDataException OrElse
                                TypeOf ex Is IOException
       ' a key/gzip/size problem: no file this round.
@@ -446,27 +446,27 @@ Public NotInheritable Class SilaOfflineAnswersFile
     ' The version is big-endian 16-bit, so byte 8 stays 0. The flags at 10 and 11 stay 0 from the
     ' new array.
     header(9) = FormatVersion
-    Buffer.BlockCopy(SilaOfflineFileSync.CompanyKeyId(companyPublic), 0, header, 12, 32)
+    Buffer.BlockCopy(VelratoOfflineFileSync.CompanyKeyId(companyPublic), 0, header, 12, 32)
     Buffer.BlockCopy(GuidRawBytes(deviceKey), 0, header, 44, 16)
-    Buffer.BlockCopy(SilaOfflineCrypto.UInt64BE(CULng(serial)), 0, header, 60, 8)
+    Buffer.BlockCopy(VelratoOfflineCrypto.UInt64BE(CULng(serial)), 0, header, 60, 8)
     Dim issuedUtc As Long =
       CLng((DateTime.UtcNow - New DateTime(1970, 1, 1, 0, 0, 0, DateTimeKind.Utc)).TotalSeconds)
     ' Clamped at 0 so that a clock before 1970 cannot wrap into a huge unsigned value.
-    Buffer.BlockCopy(SilaOfflineCrypto.UInt64BE(CULng(Math.Max(0L, issuedUtc))), 0, header, 68, 8)
-    Buffer.BlockCopy(SilaOfflineCrypto.UInt64BE(CULng(settled)), 0, header, 76, 8)
+    Buffer.BlockCopy(VelratoOfflineCrypto.UInt64BE(CULng(Math.Max(0L, issuedUtc))), 0, header, 68, 8)
+    Buffer.BlockCopy(VelratoOfflineCrypto.UInt64BE(CULng(settled)), 0, header, 76, 8)
     ' Count is written after the pending and finals lists are merged, so it matches the number of
     ' entries written to the body.
-    Buffer.BlockCopy(SilaOfflineCrypto.UInt32BE(CUInt(pending.Count)), 0, header, 84, 4)
+    Buffer.BlockCopy(VelratoOfflineCrypto.UInt32BE(CUInt(pending.Count)), 0, header, 84, 4)
     Dim signable As Byte() = New Byte(HeaderLength + bodyBytes.Length - 1) {}
     Buffer.BlockCopy(header, 0, signable, 0, HeaderLength)
     Buffer.BlockCopy(bodyBytes, 0, signable, HeaderLength, bodyBytes.Length)
-    Dim signature As Byte() = SilaOfflineCrypto.Sign(SilaOfflineCrypto.Sha256Bytes(signable), companyPrivate)
+    Dim signature As Byte() = VelratoOfflineCrypto.Sign(VelratoOfflineCrypto.Sha256Bytes(signable), companyPrivate)
     ' Example: a 2,000-byte body with a 256-byte signature gives 88 + 2,000 + 8 + 256 = 2,352
     ' bytes.
     Dim sealed As Byte() = New Byte(signable.Length + 8 + signature.Length - 1) {}
     Buffer.BlockCopy(signable, 0, sealed, 0, signable.Length)
     Buffer.BlockCopy(TrailerMagic, 0, sealed, signable.Length, 4)
-    Buffer.BlockCopy(SilaOfflineCrypto.UInt32BE(CUInt(signature.Length)), 0, sealed, signable.Length + 4, 4)
+    Buffer.BlockCopy(VelratoOfflineCrypto.UInt32BE(CUInt(signature.Length)), 0, sealed, signable.Length + 4, 4)
     Buffer.BlockCopy(signature, 0, sealed, signable.Length + 8, signature.Length)
     Return sealed
   End Function
@@ -504,7 +504,7 @@ Public NotInheritable Class SilaOfflineAnswersFile
       For scan As Integer = total - 8 - 64 To Math.Max(HeaderLength, total - 8 - 1024) Step -1
         If bytes(scan) = TrailerMagic(0) AndAlso bytes(scan + 1) = TrailerMagic(1) AndAlso
            bytes(scan + 2) = TrailerMagic(2) AndAlso bytes(scan + 3) = TrailerMagic(3) AndAlso
-           SilaOfflineCrypto.ReadUInt32BE(bytes, scan + 4) = total - scan - 8 Then
+           VelratoOfflineCrypto.ReadUInt32BE(bytes, scan + 4) = total - scan - 8 Then
           lineOffset = scan
           Exit For
         End If
@@ -521,7 +521,7 @@ Public NotInheritable Class SilaOfflineAnswersFile
       Buffer.BlockCopy(bytes, 12, keyid, 0, 32)
       ' Compared in fixed time, and only against the key id of the public key this device was
       ' provisioned with.
-      If Not SilaOfflineCrypto.FixedTimeEquals(SilaOfflineFileSync.CompanyKeyId(device.CompanyPublicKey), keyid) Then
+      If Not VelratoOfflineCrypto.FixedTimeEquals(VelratoOfflineFileSync.CompanyKeyId(device.CompanyPublicKey), keyid) Then
         result.Status = "wrong_company"
         Return result
       End If
@@ -530,7 +530,7 @@ Public NotInheritable Class SilaOfflineAnswersFile
       Dim deviceParsed As Guid
       ' The raw bytes are the Guid's "N" hex text in order, as written by GuidRawBytes, and not
       ' the mixed-endian layout of Guid.ToByteArray. Both sides must keep to this same conversion.
-      If Not Guid.TryParseExact(SilaOfflineCrypto.ToHex(deviceRaw), "N", deviceParsed) OrElse
+      If Not Guid.TryParseExact(VelratoOfflineCrypto.ToHex(deviceRaw), "N", deviceParsed) OrElse
          Not String.Equals(deviceParsed.ToString("D"), device.DeviceKey, StringComparison.OrdinalIgnoreCase) Then
         result.Status = "wrong_device"
         Return result
@@ -541,14 +541,14 @@ Public NotInheritable Class SilaOfflineAnswersFile
       Buffer.BlockCopy(bytes, lineOffset + 8, signature, 0, signature.Length)
       ' The signature covers every byte before the trailer, which is the header and the gzip body.
       ' The key id and device checked above are therefore only trusted from here on.
-      If Not SilaOfflineCrypto.Verify(SilaOfflineCrypto.Sha256Bytes(signable), signature, device.CompanyPublicKey) Then
+      If Not VelratoOfflineCrypto.Verify(VelratoOfflineCrypto.Sha256Bytes(signable), signature, device.CompanyPublicKey) Then
         result.Status = "file_altered"
         Return result
       End If
       ' everything after this point is the delivery arbitration.
       Dim serial As Long = ReadSigned(bytes, 60)
       Dim settled As Long = ReadSigned(bytes, 76)
-      Dim count As Long = SilaOfflineCrypto.ReadUInt32BE(bytes, 84)
+      Dim count As Long = VelratoOfflineCrypto.ReadUInt32BE(bytes, 84)
       ' ReadSigned returns -1 for values with the top bit set, so such a serial or settled value
       ' ends as bad_format.
       If serial < 1 OrElse settled < 0 Then Return result
@@ -595,7 +595,7 @@ Public NotInheritable Class SilaOfflineAnswersFile
           If Guid.TryParse(info.RequestId, requestKey) Then files(requestKey) = info
         End If
       Next
-      Dim tally As New SilaOfflineReadResult
+      Dim tally As New VelratoOfflineReadResult
       For Each node As JToken In answersNode
         Dim info As JObject = TryCast(node, JObject)
         If info Is Nothing Then Return result
@@ -605,8 +605,8 @@ Public NotInheritable Class SilaOfflineAnswersFile
         Dim entry As SilaOfflineStateInfo = Nothing
         If Not files.TryGetValue(requestGuid, entry) Then Continue For
         Try
-          SilaOfflineSync.ApplyAnswer(store, entry, JText(info, "state"), JText(info, "resultCode"),
-            JText(info, "errorCode"), SilaOfflineSync.OfficialNumberOf(JText(info, "documentNo")), tally)
+          VelratoOfflineSync.ApplyAnswer(store, entry, JText(info, "state"), JText(info, "resultCode"),
+            JText(info, "errorCode"), VelratoOfflineSync.OfficialNumberOf(JText(info, "documentNo")), tally)
         Catch ex As ArgumentException
           ' an entry the request can no longer take counts as unchanged.
           tally.Unchanged += 1
@@ -685,7 +685,7 @@ Public NotInheritable Class SilaOfflineAnswersFile
   ''' </summary>
   Private Shared Function GuidRawBytes(value As Guid) As Byte()
     Dim bytes As Byte() = Nothing
-    If Not SilaOfflineCrypto.TryFromHex(value.ToString("N"), 16, bytes) Then
+    If Not VelratoOfflineCrypto.TryFromHex(value.ToString("N"), 16, bytes) Then
       Throw New InvalidDataException("guid")
     End If
     Return bytes

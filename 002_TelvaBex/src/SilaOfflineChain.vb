@@ -44,7 +44,7 @@ Public NotInheritable Class SilaOfflineEntry
 
     ''' <summary>This entry as JSON, written by the canonical JSON writer.</summary>
     Public Function ToJson() As String
-        Return SilaOfflineCanonicalJson.Write(ToJObject())
+        Return VelratoOfflineCanonicalJson.Write(ToJObject())
     End Function
 
     Public Function ToJObject() As Newtonsoft.Json.Linq.JObject
@@ -170,8 +170,8 @@ Public NotInheritable Class SilaOfflineSeal
         Dim payloadBytes As Byte() = Nothing
         ' The hex must decode to exactly 32 bytes, so the two raw 32-byte writes below always
         ' have full input.
-        If Not SilaOfflineCrypto.TryFromHex(prevSeal, 32, prevBytes) OrElse
-                Not SilaOfflineCrypto.TryFromHex(payloadHash, 32, payloadBytes) Then
+        If Not VelratoOfflineCrypto.TryFromHex(prevSeal, 32, prevBytes) OrElse
+                Not VelratoOfflineCrypto.TryFromHex(payloadHash, 32, payloadBytes) Then
             Throw New ArgumentException("seal input")
         End If
         ' A negative seq is refused here because CULng would otherwise fail with an overflow
@@ -187,28 +187,28 @@ Public NotInheritable Class SilaOfflineSeal
             Dim tag As Byte() = System.Text.Encoding.ASCII.GetBytes("SILA-OFFLINE-SEAL-V2")
             buffer.Write(tag, 0, tag.Length)
             buffer.Write(prevBytes, 0, 32)
-            Dim seqBytes As Byte() = SilaOfflineCrypto.UInt64BE(CULng(seq))
+            Dim seqBytes As Byte() = VelratoOfflineCrypto.UInt64BE(CULng(seq))
             buffer.Write(seqBytes, 0, 8)
-            SilaOfflineCrypto.WritePrefixed(buffer, System.Text.Encoding.UTF8.GetBytes(requestId))
+            VelratoOfflineCrypto.WritePrefixed(buffer, System.Text.Encoding.UTF8.GetBytes(requestId))
             buffer.Write(payloadBytes, 0, 32)
             ' The bits of userNo are kept as they are, so a negative number seals as its
             ' unsigned pattern: -1 goes in as 4294967295. The GetBytes and ToUInt32 round trip
             ' uses the same machine byte order both ways.
-            Dim userBytes As Byte() = SilaOfflineCrypto.UInt32BE(BitConverter.ToUInt32(BitConverter.GetBytes(userNo), 0))
+            Dim userBytes As Byte() = VelratoOfflineCrypto.UInt32BE(BitConverter.ToUInt32(BitConverter.GetBytes(userNo), 0))
             buffer.Write(userBytes, 0, 4)
             ' The instant goes in by its second-exact text, so fractions of a second never
             ' reach the seal.
-            SilaOfflineCrypto.WritePrefixed(buffer, System.Text.Encoding.ASCII.GetBytes(FormatUtc(capturedUtc)))
-            SilaOfflineCrypto.WritePrefixed(buffer, System.Text.Encoding.UTF8.GetBytes(kind))
-            SilaOfflineCrypto.WritePrefixed(buffer, System.Text.Encoding.ASCII.GetBytes(device))
-            SilaOfflineCrypto.WritePrefixed(buffer, System.Text.Encoding.ASCII.GetBytes(reference))
-            SilaOfflineCrypto.WritePrefixed(buffer, System.Text.Encoding.ASCII.GetBytes(localDate))
-            SilaOfflineCrypto.WritePrefixed(buffer, System.Text.Encoding.UTF8.GetBytes(app))
+            VelratoOfflineCrypto.WritePrefixed(buffer, System.Text.Encoding.ASCII.GetBytes(FormatUtc(capturedUtc)))
+            VelratoOfflineCrypto.WritePrefixed(buffer, System.Text.Encoding.UTF8.GetBytes(kind))
+            VelratoOfflineCrypto.WritePrefixed(buffer, System.Text.Encoding.ASCII.GetBytes(device))
+            VelratoOfflineCrypto.WritePrefixed(buffer, System.Text.Encoding.ASCII.GetBytes(reference))
+            VelratoOfflineCrypto.WritePrefixed(buffer, System.Text.Encoding.ASCII.GetBytes(localDate))
+            VelratoOfflineCrypto.WritePrefixed(buffer, System.Text.Encoding.UTF8.GetBytes(app))
             ' The branch is widened to Long first and sealed as 8 bytes, so -1 goes in as
             ' 18446744073709551615. Sealing it in 4 bytes would change every existing seal.
-            Dim branchBytes As Byte() = SilaOfflineCrypto.UInt64BE(BitConverter.ToUInt64(BitConverter.GetBytes(CLng(branchId)), 0))
+            Dim branchBytes As Byte() = VelratoOfflineCrypto.UInt64BE(BitConverter.ToUInt64(BitConverter.GetBytes(CLng(branchId)), 0))
             buffer.Write(branchBytes, 0, 8)
-            Return SilaOfflineCrypto.Sha256Bytes(buffer.ToArray())
+            Return VelratoOfflineCrypto.Sha256Bytes(buffer.ToArray())
         End Using
     End Function
 
@@ -225,7 +225,7 @@ Public NotInheritable Class SilaOfflineSeal
                                        localDate As String,
                                        app As String,
                                        branchId As Integer) As String
-        Return SilaOfflineCrypto.ToHex(ComputeSealBytes(prevSeal, seq, requestId, payloadHash, userNo, capturedUtc, kind, device, reference, localDate, app, branchId))
+        Return VelratoOfflineCrypto.ToHex(ComputeSealBytes(prevSeal, seq, requestId, payloadHash, userNo, capturedUtc, kind, device, reference, localDate, app, branchId))
     End Function
 
     ''' <summary>
@@ -258,12 +258,12 @@ Public NotInheritable Class SilaOfflineSeal
         ' The entry keeps the truncated instant, so its CapturedUtc equals what ToJson writes
         ' and TryParse reads back.
         Dim capturedSecond As Date = TruncateToSecond(capturedUtc)
-        Dim payloadHash As String = SilaOfflineCanonicalJson.PayloadHashSql(payload)
+        Dim payloadHash As String = VelratoOfflineCanonicalJson.PayloadHashSql(payload)
         ' For seq 12 on device 07 the reference is 12-07.
         Dim reference As String = seq.ToString(CultureInfo.InvariantCulture) & "-" & deviceCode
         Dim sealBytes As Byte() = ComputeSealBytes(prevSeal, seq, requestId, payloadHash, userNo, capturedSecond, kind, deviceCode, reference, localDate, app, branchId)
         ' The signature covers the raw seal bytes, not their hex.
-        Dim signature As Byte() = SilaOfflineCrypto.Sign(sealBytes, devicePrivateKey)
+        Dim signature As Byte() = VelratoOfflineCrypto.Sign(sealBytes, devicePrivateKey)
         Return New SilaOfflineEntry() With {
             .Version = 1,
             .Seq = seq,
@@ -278,7 +278,7 @@ Public NotInheritable Class SilaOfflineSeal
             .Payload = payload,
             .PayloadHash = payloadHash,
             .PrevSeal = prevSeal,
-            .Seal = SilaOfflineCrypto.ToHex(sealBytes),
+            .Seal = VelratoOfflineCrypto.ToHex(sealBytes),
             .Signature = Convert.ToBase64String(signature),
             .App = app
         }
@@ -395,9 +395,9 @@ Public NotInheritable Class SilaOfflineSeal
         ' The bytes are discarded; only the hex form and the 32-byte length are checked here.
         ' Whether the seal matches is left to VerifyEntry.
         Dim fixedBytes As Byte() = Nothing
-        If Not SilaOfflineCrypto.TryFromHex(payloadHash, 32, fixedBytes) OrElse
-                Not SilaOfflineCrypto.TryFromHex(prevSeal, 32, fixedBytes) OrElse
-                Not SilaOfflineCrypto.TryFromHex(seal, 32, fixedBytes) Then
+        If Not VelratoOfflineCrypto.TryFromHex(payloadHash, 32, fixedBytes) OrElse
+                Not VelratoOfflineCrypto.TryFromHex(prevSeal, 32, fixedBytes) OrElse
+                Not VelratoOfflineCrypto.TryFromHex(seal, 32, fixedBytes) Then
             reason = "hex"
             Return False
         End If
@@ -483,7 +483,7 @@ Public NotInheritable Class SilaOfflineSeal
         End If
         ' The checks run in a fixed order, ref, payload hash, seal, then signature, and the
         ' first failure is the one returned.
-        If entry.Payload Is Nothing OrElse SilaOfflineCanonicalJson.PayloadHashSql(entry.Payload) <> entry.PayloadHash Then
+        If entry.Payload Is Nothing OrElse VelratoOfflineCanonicalJson.PayloadHashSql(entry.Payload) <> entry.PayloadHash Then
             Return Fail(SilaOfflineBreakKind.BadPayloadHash, entry.Seq, "payload hash does not match the payload", verified)
         End If
 
@@ -499,7 +499,7 @@ Public NotInheritable Class SilaOfflineSeal
         End Try
         ' The seal is compared as text, so the stored seal must be spelled exactly as ToHex
         ' spells it.
-        If SilaOfflineCrypto.ToHex(expectedBytes) <> entry.Seal Then
+        If VelratoOfflineCrypto.ToHex(expectedBytes) <> entry.Seal Then
             Return Fail(SilaOfflineBreakKind.BadSeal, entry.Seq, "seal does not match the entry fields", verified)
         End If
 
@@ -511,7 +511,7 @@ Public NotInheritable Class SilaOfflineSeal
         End Try
         ' At this point expectedBytes equals the stored seal, so the signature is checked over
         ' the raw 32 seal bytes.
-        If Not SilaOfflineCrypto.Verify(expectedBytes, signature, devicePublicKey) Then
+        If Not VelratoOfflineCrypto.Verify(expectedBytes, signature, devicePublicKey) Then
             Return Fail(SilaOfflineBreakKind.BadSignature, entry.Seq, "signature does not match the device key", verified)
         End If
 

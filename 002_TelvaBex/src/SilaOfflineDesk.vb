@@ -36,7 +36,7 @@ Friend NotInheritable Class SilaOfflineDesk
         Try
             Dim identity = SilaDeviceIdentity.Current()
             If identity Is Nothing OrElse String.IsNullOrEmpty(identity.Hardware) Then Return String.Empty
-            Return SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(identity.Hardware)))
+            Return VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(identity.Hardware)))
         Catch
             Return String.Empty
         End Try
@@ -376,7 +376,7 @@ Friend NotInheritable Class SilaOfflineDesk
         Try
             If decision Is Nothing OrElse decision.Allowed Then Exit Sub
             Dim code = "OFFLINE_" & Regex.Replace(If(decision.Reason, "unknown"), "[^A-Za-z0-9]", "_").ToUpperInvariant()
-            SilaActivationLog.Note("Offline", "SignIn", code, Nothing)
+            VelratoActivationLog.Note("Offline", "SignIn", code, Nothing)
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             Trace.TraceWarning("SILA_DESKTOP_OFFLINE_LICENCE_LOG_FAILED " & ex.GetType().Name)
         End Try

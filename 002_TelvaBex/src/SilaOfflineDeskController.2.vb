@@ -94,7 +94,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
             _snapshot = loaded.Snapshot
             _snapshot.RefreshCaptured(acquired, 0L)
             _device = acquired.Device.DeviceCode
-            _stopped = SilaOfflineDeviceState.IsStopped(acquired)
+            _stopped = VelratoOfflineDeviceState.IsStopped(acquired)
             ' The status is set to Ok before the pending cards and the day are built. If either of
             ' those throws, the exception leaves Load with the status still Ok.
             _status = SilaDeskOpenStatus.Ok

@@ -220,7 +220,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
             End If
             ' The stopped flag is re-read from the store and cached, so later Save and BeginEdit
             ' calls refuse at once without opening the store.
-            _stopped = SilaOfflineDeviceState.IsStopped(store)
+            _stopped = VelratoOfflineDeviceState.IsStopped(store)
             If _stopped Then
                 result.Status = SilaDeskSaveStatus.Stopped
                 result.Message = StoppedLine

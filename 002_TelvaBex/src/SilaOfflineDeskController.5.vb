@@ -218,7 +218,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
             Dim serials = TryCast(obj("serials"), JArray)
             If serials IsNot Nothing Then
                 For Each serialRow As JToken In serials
-                    Dim serial = SilaOfflineSerials.Clean(CStr(serialRow))
+                    Dim serial = VelratoOfflineSerials.Clean(CStr(serialRow))
                     ' Serials that are empty after cleaning are dropped.
                     If serial.Length = 0 Then Continue For
                     line.Serials.Add(serial)

@@ -390,10 +390,10 @@ Partial Public NotInheritable Class SilaOfflineDeskController
             ' Count modes never take serials, whatever the engine kind allows.
             Case SilaDeskMode.StockCount, SilaDeskMode.ItemStocktake : Return False
         End Select
-        Return SilaOfflineSerials.ScreenKind(EngineKind(mode))
+        Return VelratoOfflineSerials.ScreenKind(EngineKind(mode))
     End Function
     Public Shared Function SerialOutMode(mode As SilaDeskMode) As Boolean
-        Return SerialMode(mode) AndAlso SilaOfflineSerials.TakesOut(EngineKind(mode))
+        Return SerialMode(mode) AndAlso VelratoOfflineSerials.TakesOut(EngineKind(mode))
     End Function
     Public Function SerialsMissing(doc As SilaDeskDocument, line As SilaDeskLine) As Integer
         If Not TakesSerials(doc, line) Then Return 0
@@ -435,7 +435,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
     End Function
     Public Function SerialWarning(doc As SilaDeskDocument, line As SilaDeskLine, serial As String) As String
         If Not TakesSerials(doc, line) Then Return String.Empty
-        Dim clean As String = SilaOfflineSerials.Clean(serial)
+        Dim clean As String = VelratoOfflineSerials.Clean(serial)
         Dim out As Boolean = SerialOutMode(doc.Mode)
         Dim known As Boolean = _snapshot.SerialAvailable(line.Item.Id, clean) OrElse
             (out AndAlso doc.EditSerials.Contains(line.Item.Id.ToString(CultureInfo.InvariantCulture) & "|" & clean))
@@ -451,7 +451,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
         ' Any rejection returns before line.Serials is assigned, so the line keeps its previous
         ' serials.
         For Each item In If(serials, Enumerable.Empty(Of String)())
-            Dim serial As String = SilaOfflineSerials.Clean(item)
+            Dim serial As String = VelratoOfflineSerials.Clean(item)
             If serial.Length = 0 Then Continue For
             If serial.Length > 200 Then Return SerialLongLine
             If taken.Contains(serial) OrElse Not kept.Add(serial) Then
@@ -468,7 +468,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
         Return String.Empty
     End Function
     Public Function AddBySerial(doc As SilaDeskDocument, code As String) As SilaDeskAddResult
-        Dim serial As String = SilaOfflineSerials.Clean(code)
+        Dim serial As String = VelratoOfflineSerials.Clean(code)
         Dim notFound As SilaDeskAddResult = New SilaDeskAddResult() With {.NotFound = True, .Message = SerialNotFoundLine}
         ' Only modes that issue serials can add by serial.
         If doc Is Nothing OrElse Not SerialOutMode(doc.Mode) OrElse _snapshot Is Nothing OrElse

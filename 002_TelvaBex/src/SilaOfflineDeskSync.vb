@@ -90,7 +90,7 @@ Public NotInheritable Class SilaOfflineDeskSync
             Case "off"
                 Return NoConnectionLine
             Case Else
-                Dim line As String = SilaOfflineShell.CycleMessage(status)
+                Dim line As String = VelratoOfflineShell.CycleMessage(status)
                 ' An empty cycle message falls back to the no-connection line, so the user
                 ' never sees a blank status.
                 Return If(line.Length > 0, line, NoConnectionLine)
@@ -169,7 +169,7 @@ Public NotInheritable Class SilaOfflineDeskSync
     End Function
 
     Private Shared Function RunShellCycle() As Task(Of VelratoOfflineRunnerStatus)
-        Return SilaOfflineShell.EnsureAutoSync().TriggerAsync("manual", True, "send")
+        Return VelratoOfflineShell.EnsureAutoSync().TriggerAsync("manual", True, "send")
     End Function
 
     Public Shared ReadOnly Property IsSending As Boolean
@@ -186,7 +186,7 @@ Public NotInheritable Class SilaOfflineDeskSync
         ' Only one send runs at a time. A second call returns the busy message without
         ' starting a cycle, and the Finally block always clears the flag.
         If Interlocked.CompareExchange(_sending, 1, 0) <> 0 Then Return New SilaDeskActionResult() With {
-            .Ok = False, .Line = SilaOfflineShell.CycleMessage(New VelratoOfflineRunnerStatus() With {.Result = "busy"})}
+            .Ok = False, .Line = VelratoOfflineShell.CycleMessage(New VelratoOfflineRunnerStatus() With {.Result = "busy"})}
         Try
             If controller IsNot Nothing Then controller.ReleaseStore()
             Dim status As VelratoOfflineRunnerStatus = Nothing
@@ -258,7 +258,7 @@ Public NotInheritable Class SilaOfflineDeskSync
     End Function
 
     Private Shared Function RunImport(connectionString As String, filePath As String, actorUserNo As Long) As SilaOfflineFileImportResult
-        Return SilaOfflineFileSync.Import(connectionString, filePath, actorUserNo, Nothing)
+        Return VelratoOfflineFileSync.Import(connectionString, filePath, actorUserNo, Nothing)
     End Function
 
     Public Shared Async Function ImportAsync(connectionString As String, filePath As String, actorUserNo As Long) As Task(Of SilaDeskActionResult)

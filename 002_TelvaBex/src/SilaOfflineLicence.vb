@@ -156,7 +156,7 @@ Public NotInheritable Class SilaOfflineLicence
                 ' from the saved licence state, with no registry or network access.
                 Dim session As New SilaLicenseSession(
                     Function() New SilaGroupedCoordinator(
-                        SilaGroupedRootResolver.Resolve(env.LicenceRoot, env.AppCode, machine),
+                        VelratoGroupedRootResolver.Resolve(env.LicenceRoot, env.AppCode, machine),
                         env.UtcNow, env.Elapsed),
                     Function() env.AppCode,
                     Function(configuration As String, registryKey As String) _
@@ -263,7 +263,7 @@ Public NotInheritable Class SilaOfflineLicence
                context.AgreementId <= 0 OrElse result.TrustedNowUtc = DateTime.MinValue Then
                 Return False
             End If
-            Return SilaGroupedPolicy.IsDeviceLeaseUsable(
+            Return VelratoGroupedPolicy.IsDeviceLeaseUsable(
                 lease, context.CreateRequest(SilaGroupedOperation.DeviceLease, Nothing, Nothing, 0), _
                          result.TrustedNowUtc, New List(Of VelratoGroupedResponse)())
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException

@@ -155,7 +155,7 @@ Public NotInheritable Class SilaOfflineLogin
         ' The card is written straight to disk through WriteFileAtomic and
         ' SilaOfflineCrypto.Protect. TryReadCardFile unprotects it the same way.
         WriteFileAtomic(Path.Combine(store.Folder, CardFileName),
-                        SilaOfflineCrypto.Protect(Encoding.UTF8.GetBytes(SilaOfflineCanonicalJson.Write(card))))
+                        VelratoOfflineCrypto.Protect(Encoding.UTF8.GetBytes(VelratoOfflineCanonicalJson.Write(card))))
 
     End Sub
 
@@ -191,7 +191,7 @@ Public NotInheritable Class SilaOfflineLogin
         Try
             If Not File.Exists(filePath) Then Return Nothing
 
-            Dim card As JObject = LoadObject(StrictUtf8.GetString(SilaOfflineCrypto.Unprotect(File.ReadAllBytes(filePath))))
+            Dim card As JObject = LoadObject(StrictUtf8.GetString(VelratoOfflineCrypto.Unprotect(File.ReadAllBytes(filePath))))
             ' Any version other than 1 is not read.
             If card.Value(Of Long)("v") <> 1L Then Return Nothing
 
@@ -444,7 +444,7 @@ Public NotInheritable Class SilaOfflineLogin
             Dim seenPath As String = Path.Combine(companyFolder, SeenFileName.Replace("/"c, "\"c))
             If Not File.Exists(grantPath) OrElse Not File.Exists(seenPath) Then Return Nothing
 
-            Dim grant As JObject = LoadObject(StrictUtf8.GetString(SilaOfflineCrypto.Unprotect(File.ReadAllBytes(grantPath))))
+            Dim grant As JObject = LoadObject(StrictUtf8.GetString(VelratoOfflineCrypto.Unprotect(File.ReadAllBytes(grantPath))))
             If grant.Value(Of Long)("v") <> 1L OrElse grant.Value(Of String)("state") <> "granted" Then Return Nothing
 
             Dim businessId As Guid
@@ -482,7 +482,7 @@ Public NotInheritable Class SilaOfflineLogin
                 Return Nothing
             End If
 
-            Dim seen As JObject = LoadObject(StrictUtf8.GetString(SilaOfflineCrypto.Unprotect(File.ReadAllBytes(seenPath))))
+            Dim seen As JObject = LoadObject(StrictUtf8.GetString(VelratoOfflineCrypto.Unprotect(File.ReadAllBytes(seenPath))))
 
             ' The seen file must name the same company key, so seen files from another folder are
             ' not combined with this grant.
@@ -543,7 +543,7 @@ Public NotInheritable Class SilaOfflineLogin
             Dim answersFile As String = Path.Combine(companyFolder, AnswersFileName.Replace("/"c, "\"c))
             If Not File.Exists(answersFile) Then Return Nothing
 
-            Dim answersRecord As JObject = LoadObject(StrictUtf8.GetString(SilaOfflineCrypto.Unprotect(File.ReadAllBytes(answersFile))))
+            Dim answersRecord As JObject = LoadObject(StrictUtf8.GetString(VelratoOfflineCrypto.Unprotect(File.ReadAllBytes(answersFile))))
             If answersRecord.Value(Of Long)("v") <> 1L OrElse Not String.Equals(answersRecord.Value(Of String)("company_key"), companyKey, StringComparison.Ordinal) Then Return Nothing
 
             Dim answerSet As JObject = TryCast(answersRecord("answers"), JObject)
@@ -615,7 +615,7 @@ Public NotInheritable Class SilaOfflineLogin
         ' The verifier is bound to the context of company folder name, user number and device key,
         ' with 210000 iterations. TrySignIn and PrepareVerifier rebuild that context from the same
         ' three values, so all of them must change together.
-        Dim verifier As VelratoOfflineVerifier = SilaOfflineCrypto.CreateVerifier(
+        Dim verifier As VelratoOfflineVerifier = VelratoOfflineCrypto.CreateVerifier(
                                                    password, ContextFor(store, userNo, device.DeviceKey),
                                                    210000)
 
@@ -671,12 +671,12 @@ Public NotInheritable Class SilaOfflineLogin
 
         ' A password the existing verifier already accepts keeps its salt and hash, so no new
         ' verifier work is done and the file content stays the same.
-        If existing IsNot Nothing AndAlso SilaOfflineCrypto.VerifyPassword(password, context, existing.Verifier) Then
+        If existing IsNot Nothing AndAlso VelratoOfflineCrypto.VerifyPassword(password, context, existing.Verifier) Then
             verifier = existing.Verifier
             result = PrepareKept
 
         Else
-            verifier = SilaOfflineCrypto.CreateVerifier(password, context, 210000)
+            verifier = VelratoOfflineCrypto.CreateVerifier(password, context, 210000)
             result = If(existing Is Nothing, PrepareCreated, PrepareReplaced)
 
         End If
@@ -785,7 +785,7 @@ Public NotInheritable Class SilaOfflineLogin
     End Function
 
     Private Shared Function ContextFor(ByVal store As VelratoOfflineStore, ByVal userNo As Long, ByVal deviceKey As String) As Byte()
-        Return SilaOfflineCrypto.BuildContext(Path.GetFileName(store.Folder), userNo, deviceKey)         'company folder, user and device
+        Return VelratoOfflineCrypto.BuildContext(Path.GetFileName(store.Folder), userNo, deviceKey)         'company folder, user and device
     End Function
 
     Private Shared Function UserFileName(ByVal userNo As Long) As String
@@ -881,9 +881,9 @@ Public NotInheritable Class SilaOfflineLogin
             'an unknown user costs the same verification work as a known one
             Dim dummy As VelratoOfflineVerifier = New VelratoOfflineVerifier()
             dummy.Iterations = 210000
-            dummy.Salt = SilaOfflineCrypto.RandomBytes(16)
-            dummy.Hash = SilaOfflineCrypto.RandomBytes(32)
-            SilaOfflineCrypto.VerifyPassword(If(password, String.Empty), ContextFor(store, 0, device.DeviceKey), dummy)
+            dummy.Salt = VelratoOfflineCrypto.RandomBytes(16)
+            dummy.Hash = VelratoOfflineCrypto.RandomBytes(32)
+            VelratoOfflineCrypto.VerifyPassword(If(password, String.Empty), ContextFor(store, 0, device.DeviceKey), dummy)
 
             result.Status = SilaOfflineSignInStatus.UnknownUser
             Return result
@@ -917,7 +917,7 @@ Public NotInheritable Class SilaOfflineLogin
 
         End Try
 
-        If Not SilaOfflineCrypto.VerifyPassword(If(password, String.Empty),
+        If Not VelratoOfflineCrypto.VerifyPassword(If(password, String.Empty),
                                                 ContextFor(store, record.UserNo, device.DeviceKey), record.Verifier) Then
             Try
                 ' The count comes from the lock file, so it carries across restarts. It is cleared
@@ -1169,7 +1169,7 @@ Public NotInheritable Class SilaOfflineLogin
 
     ''' <summary>The canonical JSON text of an object as UTF-8 bytes.</summary>
     Private Shared Function PlainJson(ByVal o As JObject) As Byte()
-        Return Encoding.UTF8.GetBytes(SilaOfflineCanonicalJson.Write(o))
+        Return Encoding.UTF8.GetBytes(VelratoOfflineCanonicalJson.Write(o))
     End Function
 
     ''' <summary>A user's record or nothing. A file that cannot be read as the

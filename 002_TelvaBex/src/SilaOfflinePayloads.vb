@@ -639,22 +639,22 @@ Public NotInheritable Class SilaOfflinePayloads
     End Function
 
     Public Shared Function BuildInvoice(model As SilaOfflineInvoiceCapture) As String
-        Return SilaOfflineCanonicalJson.Write(InvoiceBody(model, True))
+        Return VelratoOfflineCanonicalJson.Write(InvoiceBody(model, True))
     End Function
 
     Public Shared Function BuildReceipt(model As SilaOfflineReceiptCapture) As String
-        Return SilaOfflineCanonicalJson.Write(ReceiptBody(model, True))
+        Return VelratoOfflineCanonicalJson.Write(ReceiptBody(model, True))
     End Function
 
     ''' <summary>
     ''' The canonical body for a submit with connectivity: no offline block.
     ''' </summary>
     Public Shared Function BuildInvoiceOnline(model As SilaOfflineInvoiceCapture) As String
-        Return SilaOfflineCanonicalJson.Write(InvoiceBody(model, False))
+        Return VelratoOfflineCanonicalJson.Write(InvoiceBody(model, False))
     End Function
 
     Public Shared Function BuildReceiptOnline(model As SilaOfflineReceiptCapture) As String
-        Return SilaOfflineCanonicalJson.Write(ReceiptBody(model, False))
+        Return VelratoOfflineCanonicalJson.Write(ReceiptBody(model, False))
     End Function
 
     ''' <summary>Stock document kinds: transfer, issue, receipt, opening. Only
@@ -811,11 +811,11 @@ Public NotInheritable Class SilaOfflinePayloads
     End Function
 
     Public Shared Function BuildStock(model As SilaOfflineStockCapture) As String
-        Return SilaOfflineCanonicalJson.Write(StockBody(model, True))
+        Return VelratoOfflineCanonicalJson.Write(StockBody(model, True))
     End Function
 
     Public Shared Function BuildStockOnline(model As SilaOfflineStockCapture) As String
-        Return SilaOfflineCanonicalJson.Write(StockBody(model, False))
+        Return VelratoOfflineCanonicalJson.Write(StockBody(model, False))
     End Function
 
     ''' <summary>
@@ -923,11 +923,11 @@ Public NotInheritable Class SilaOfflinePayloads
     End Function
 
     Public Shared Function BuildJournal(model As SilaOfflineJournalCapture) As String
-        Return SilaOfflineCanonicalJson.Write(JournalBody(model, True))
+        Return VelratoOfflineCanonicalJson.Write(JournalBody(model, True))
     End Function
 
     Public Shared Function BuildJournalOnline(model As SilaOfflineJournalCapture) As String
-        Return SilaOfflineCanonicalJson.Write(JournalBody(model, False))
+        Return VelratoOfflineCanonicalJson.Write(JournalBody(model, False))
     End Function
 
     ''' <summary>
@@ -994,12 +994,12 @@ Public NotInheritable Class SilaOfflinePayloads
     End Function
 
     Public Shared Function BuildCurrencyPurchase(model As SilaOfflineCurrencyCapture) As String
-        Return SilaOfflineCanonicalJson.Write(CurrencyPurchaseBody(model, True))
+        Return VelratoOfflineCanonicalJson.Write(CurrencyPurchaseBody(model, True))
     End Function
 
     ''' <summary>The online variant: no offline block.</summary>
     Public Shared Function BuildCurrencyPurchaseOnline(model As SilaOfflineCurrencyCapture) As String
-        Return SilaOfflineCanonicalJson.Write(CurrencyPurchaseBody(model, False))
+        Return VelratoOfflineCanonicalJson.Write(CurrencyPurchaseBody(model, False))
     End Function
 
     ''' <summary>The sale direction: the cash account is debited and the currency
@@ -1029,11 +1029,11 @@ Public NotInheritable Class SilaOfflinePayloads
     End Function
 
     Public Shared Function BuildCurrencySale(model As SilaOfflineCurrencyCapture) As String
-        Return SilaOfflineCanonicalJson.Write(CurrencySaleBody(model, True))
+        Return VelratoOfflineCanonicalJson.Write(CurrencySaleBody(model, True))
     End Function
 
     Public Shared Function BuildCurrencySaleOnline(model As SilaOfflineCurrencyCapture) As String
-        Return SilaOfflineCanonicalJson.Write(CurrencySaleBody(model, False))
+        Return VelratoOfflineCanonicalJson.Write(CurrencySaleBody(model, False))
     End Function
 
     ''' <summary>
@@ -1110,11 +1110,11 @@ Public NotInheritable Class SilaOfflinePayloads
     End Function
 
     Public Shared Function BuildFinancial(model As SilaOfflineFinancialCapture) As String
-        Return SilaOfflineCanonicalJson.Write(FinancialBody(model, True))
+        Return VelratoOfflineCanonicalJson.Write(FinancialBody(model, True))
     End Function
 
     Public Shared Function BuildFinancialOnline(model As SilaOfflineFinancialCapture) As String
-        Return SilaOfflineCanonicalJson.Write(FinancialBody(model, False))
+        Return VelratoOfflineCanonicalJson.Write(FinancialBody(model, False))
     End Function
 
     ''' <summary>
@@ -1205,7 +1205,7 @@ Public NotInheritable Class SilaOfflinePayloads
     End Function
 
     Public Shared Function BuildCount(model As SilaOfflineCountCapture) As String
-        Return SilaOfflineCanonicalJson.Write(CountBody(model, True))
+        Return VelratoOfflineCanonicalJson.Write(CountBody(model, True))
     End Function
 
     ''' <summary>
@@ -1255,7 +1255,7 @@ Public NotInheritable Class SilaOfflinePayloads
     End Function
 
     Public Shared Function BuildJard(model As SilaOfflineJardCapture) As String
-        Return SilaOfflineCanonicalJson.Write(JardBody(model, True))
+        Return VelratoOfflineCanonicalJson.Write(JardBody(model, True))
     End Function
 
     ''' <summary>
@@ -1298,11 +1298,11 @@ Public NotInheritable Class SilaOfflinePayloads
     End Function
 
     Public Shared Function BuildSettlement(model As SilaOfflineSettlementCapture) As String
-        Return SilaOfflineCanonicalJson.Write(SettlementBody(model, True))
+        Return VelratoOfflineCanonicalJson.Write(SettlementBody(model, True))
     End Function
 
     Public Shared Function BuildSettlementOnline(model As SilaOfflineSettlementCapture) As String
-        Return SilaOfflineCanonicalJson.Write(SettlementBody(model, False))
+        Return VelratoOfflineCanonicalJson.Write(SettlementBody(model, False))
     End Function
 
     ''' <summary>
@@ -1336,7 +1336,7 @@ Public NotInheritable Class SilaOfflinePayloads
     End Function
 
     Public Shared Function BuildShiftOpen(model As SilaOfflineShiftOpenCapture) As String
-        Return SilaOfflineCanonicalJson.Write(ShiftOpenBody(model, True))
+        Return VelratoOfflineCanonicalJson.Write(ShiftOpenBody(model, True))
     End Function
 
     ''' <summary>
@@ -1397,7 +1397,7 @@ Public NotInheritable Class SilaOfflinePayloads
     End Function
 
     Public Shared Function BuildShiftClose(model As SilaOfflineShiftCloseCapture) As String
-        Return SilaOfflineCanonicalJson.Write(ShiftCloseBody(model, True))
+        Return VelratoOfflineCanonicalJson.Write(ShiftCloseBody(model, True))
     End Function
 
     ''' <summary>Amounts on cards render like every other decimal.</summary>
@@ -1444,11 +1444,11 @@ Public NotInheritable Class SilaOfflinePayloads
     End Function
 
     Public Shared Function BuildAccountCard(model As SilaOfflineAccountCardCapture) As String
-        Return SilaOfflineCanonicalJson.Write(AccountCardBody(model, True))
+        Return VelratoOfflineCanonicalJson.Write(AccountCardBody(model, True))
     End Function
 
     Public Shared Function BuildAccountCardOnline(model As SilaOfflineAccountCardCapture) As String
-        Return SilaOfflineCanonicalJson.Write(AccountCardBody(model, False))
+        Return VelratoOfflineCanonicalJson.Write(AccountCardBody(model, False))
     End Function
 
     ''' <summary>
@@ -1576,11 +1576,11 @@ Public NotInheritable Class SilaOfflinePayloads
     End Function
 
     Public Shared Function BuildItemCard(model As SilaOfflineItemCardCapture) As String
-        Return SilaOfflineCanonicalJson.Write(ItemCardBody(model, True))
+        Return VelratoOfflineCanonicalJson.Write(ItemCardBody(model, True))
     End Function
 
     Public Shared Function BuildItemCardOnline(model As SilaOfflineItemCardCapture) As String
-        Return SilaOfflineCanonicalJson.Write(ItemCardBody(model, False))
+        Return VelratoOfflineCanonicalJson.Write(ItemCardBody(model, False))
     End Function
 
     ''' <summary>
@@ -1608,11 +1608,11 @@ Public NotInheritable Class SilaOfflinePayloads
     End Function
 
     Public Shared Function BuildCategory(model As SilaOfflineCategoryCapture) As String
-        Return SilaOfflineCanonicalJson.Write(CategoryBody(model, True))
+        Return VelratoOfflineCanonicalJson.Write(CategoryBody(model, True))
     End Function
 
     Public Shared Function BuildCategoryOnline(model As SilaOfflineCategoryCapture) As String
-        Return SilaOfflineCanonicalJson.Write(CategoryBody(model, False))
+        Return VelratoOfflineCanonicalJson.Write(CategoryBody(model, False))
     End Function
 
     ''' <summary>
@@ -1632,7 +1632,7 @@ Public NotInheritable Class SilaOfflinePayloads
         ' Only these two keys are removed; the rest of the offline block stays.
         If meta IsNot Nothing Then meta.Remove("local_date")
         If meta IsNot Nothing Then meta.Remove("document_no")
-        Return SilaOfflineCanonicalJson.Write(body)
+        Return VelratoOfflineCanonicalJson.Write(body)
     End Function
 
     ''' <summary>
@@ -1652,7 +1652,7 @@ Public NotInheritable Class SilaOfflinePayloads
         ' A text without an offline block, such as an online body, is returned unchanged.
         If meta Is Nothing Then Return canonicalText
         meta("document_no") = no
-        Return SilaOfflineCanonicalJson.Write(body)
+        Return VelratoOfflineCanonicalJson.Write(body)
     End Function
 
     ''' <summary>
@@ -1685,12 +1685,12 @@ Public NotInheritable Class SilaOfflinePayloads
                                    problems.Add(path & "quantity:WEB_QUANTITY_REQUIRED")
                            End Sub
         For i As Integer = 0 To model.Outputs.Count - 1
-            Dim out As SilaOfflineManufacturingOutput = model.Outputs(i)
+            Dim out As VelratoOfflineManufacturingOutput = model.Outputs(i)
             lineProblems("outputs[" & i.ToString(CultureInfo.InvariantCulture) & "].",
                          out.LineId, out.ItemId, out.UnitId, out.Quantity, Not String.IsNullOrEmpty(out.ItemRef))
         Next
         For i As Integer = 0 To model.Raws.Count - 1
-            Dim raw As SilaOfflineManufacturingRaw = model.Raws(i)
+            Dim raw As VelratoOfflineManufacturingRaw = model.Raws(i)
             lineProblems("raws[" & i.ToString(CultureInfo.InvariantCulture) & "].",
                          raw.LineId, raw.ItemId, raw.UnitId, raw.Quantity, Not String.IsNullOrEmpty(raw.ItemRef))
         Next
@@ -1715,7 +1715,7 @@ Public NotInheritable Class SilaOfflinePayloads
         If model.Approve Then If withOffline Then body("approve") = True
         Dim outputs As New JArray()
         For i As Integer = 0 To model.Outputs.Count - 1
-            Dim out As SilaOfflineManufacturingOutput = model.Outputs(i)
+            Dim out As VelratoOfflineManufacturingOutput = model.Outputs(i)
             Dim ob As New JObject()
             ob("line_id") = out.LineId
             ob("item_id") = out.ItemId
@@ -1740,7 +1740,7 @@ Public NotInheritable Class SilaOfflinePayloads
         If model.Raws.Count > 0 Then
             Dim raws As New JArray()
             For i As Integer = 0 To model.Raws.Count - 1
-                Dim raw As SilaOfflineManufacturingRaw = model.Raws(i)
+                Dim raw As VelratoOfflineManufacturingRaw = model.Raws(i)
                 Dim rb As New JObject()
                 rb("line_id") = raw.LineId
                 rb("item_id") = raw.ItemId
@@ -1760,7 +1760,7 @@ Public NotInheritable Class SilaOfflinePayloads
         End If
         If model.Contributions.Count > 0 Then
             Dim contributions As New JArray()
-            For Each c As SilaOfflineManufacturingContribution In model.Contributions
+            For Each c As VelratoOfflineManufacturingContribution In model.Contributions
                 contributions.Add(New JObject(New JProperty("output_line_id", c.OutputLineId),
                                               New JProperty("raw_line_id", c.RawLineId),
                                               New JProperty("quantity", Decimal3(c.Quantity))))
@@ -1769,7 +1769,7 @@ Public NotInheritable Class SilaOfflinePayloads
         End If
         If model.Expenses.Count > 0 Then
             Dim expenses As New JArray()
-            For Each ex As SilaOfflineManufacturingExpense In model.Expenses
+            For Each ex As VelratoOfflineManufacturingExpense In model.Expenses
                 Dim eb As New JObject()
                 eb("account_id") = ex.AccountId
                 eb("currency_id") = ex.CurrencyId
@@ -1782,7 +1782,7 @@ Public NotInheritable Class SilaOfflinePayloads
         End If
         If model.DemandLinks.Count > 0 Then
             Dim links As New JArray()
-            For Each link As SilaOfflineManufacturingDemand In model.DemandLinks
+            For Each link As VelratoOfflineManufacturingDemand In model.DemandLinks
                 Dim lb As New JObject()
                 lb("output_line_id") = link.OutputLineId
                 ' Without a source ref, the sheet and source ids are both written, even when 0.
@@ -1827,7 +1827,7 @@ Public NotInheritable Class SilaOfflinePayloads
     End Sub
 
     Public Shared Function BuildManufacturing(model As VelratoOfflineManufacturingCapture) As String
-        Return SilaOfflineCanonicalJson.Write(ManufacturingBody(model, True))
+        Return VelratoOfflineCanonicalJson.Write(ManufacturingBody(model, True))
     End Function
 
 End Class

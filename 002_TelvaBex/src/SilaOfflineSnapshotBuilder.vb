@@ -106,7 +106,7 @@ Public NotInheritable Class SilaOfflineSnapshotBuilder
         Dim CanSeeHidden As Boolean = snapshot.Capabilities.Contains("accounting.hideaccounts.access")
 
         ' ترخيص الأرقام التسلسليّة يحدّد تحميلها في اللقطة
-        snapshot.SerialsLicensed = SilaOfflineSerials.Licensed()
+        snapshot.SerialsLicensed = VelratoOfflineSerials.Licensed()
         ' Argument order: branch filter, prices, cost, ledger, categories (item access), last
         ' sales and last purchases (both tied to price visibility), serials, hidden accounts.
         Dim Sql As String = SilaOfflineSnapshotBuilder.BuildSql(branchId > 0, CanPrice, CanCost, NeedLedger,
@@ -1076,7 +1076,7 @@ Public NotInheritable Class SilaOfflineSnapshotBuilder
             sql.Append("IF EXISTS(SELECT 1 FROM dbo.TblSheet s JOIN #books b ON b.SheetID=s.SheetID WHERE s.DocumentType IN(1,2,3,4,6,10,15,16)) AND OBJECT_ID(N'dbo.TblSerialNumber',N'U') IS NOT NULL ")
             ' The serials query is also wrapped in an N'...' literal with quotes doubled. It
             ' runs only when a book of a listed type is visible and TblSerialNumber exists.
-            sql.Append("EXEC(N'").Append(SilaOfflineSerials.SnapshotSql().Replace("'", "''")).Append("') ")
+            sql.Append("EXEC(N'").Append(VelratoOfflineSerials.SnapshotSql().Replace("'", "''")).Append("') ")
             sql.Append("ELSE SELECT CONVERT(int,0),CONVERT(nvarchar(400),N'') WHERE 1=0; ")
         Else
             sql.Append("SELECT CONVERT(int,0),CONVERT(nvarchar(400),N'') WHERE 1=0; ")

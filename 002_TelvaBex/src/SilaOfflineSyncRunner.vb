@@ -181,7 +181,7 @@ Public NotInheritable Class SilaOfflineSyncRunner
             End If
             ' The server value is applied every pass, so a stop lifted on the server also
             ' clears the local flag.
-            SilaOfflineDeviceState.SetStopped(store, server.Stopped)
+            VelratoOfflineDeviceState.SetStopped(store, server.Stopped)
             If server.Stopped Then
                 status.Result = "stopped"
                 status.Stopped = True
@@ -215,7 +215,7 @@ Public NotInheritable Class SilaOfflineSyncRunner
             ' 1) Deposit ("refresh" mode reads without depositing).
             If pending > 0 Then
                 BeginStep(status, options, token, "deposit")
-                Dim depositResult As SilaOfflineDepositResult = SilaOfflineSync.DepositAll(ConnectionOf(options, "deposit"), store)
+                Dim depositResult As VelratoOfflineDepositResult = VelratoOfflineSync.DepositAll(ConnectionOf(options, "deposit"), store)
                 status.Deposited = depositResult.Deposited
                 ' The deposited count is recorded before the status check. "disabled" maps to
                 ' off, "device_invalid" to notready and any other status to transport. Message
@@ -235,7 +235,7 @@ Public NotInheritable Class SilaOfflineSyncRunner
             ' 1b) Process the deposited rows when no worker does.
             If deposited > 0 Then
                 BeginStep(status, options, token, "process")
-                Dim processResult As SilaOfflineProcessResult = SilaOfflineSync.ProcessIfNoWorker(ConnectionOf(options, "process"), store, token)
+                Dim processResult As VelratoOfflineProcessResult = VelratoOfflineSync.ProcessIfNoWorker(ConnectionOf(options, "process"), store, token)
                 status.Processed = processResult.Processed
                 ' Only "lease_lost" ends the pass. Any other process status lets the read step
                 ' run.
@@ -249,7 +249,7 @@ Public NotInheritable Class SilaOfflineSyncRunner
             ' 2) Read available results.
             If readable > 0 Then
                 BeginStep(status, options, token, "read")
-                Dim readResult As SilaOfflineReadResult = SilaOfflineSync.ReadResults(ConnectionOf(options, "read"), store)
+                Dim readResult As VelratoOfflineReadResult = VelratoOfflineSync.ReadResults(ConnectionOf(options, "read"), store)
                 status.ResultsDone = readResult.Done
                 status.ResultsWaiting = readResult.Waiting
                 status.ResultsFailed = readResult.Failed
@@ -262,7 +262,7 @@ Public NotInheritable Class SilaOfflineSyncRunner
                 ' A stop that arrived on the server is now known locally.
                 For Each item As SilaOfflineStateInfo In store.ListStates()
                     If item.State = "failed" AndAlso String.Equals(item.ResultCode, "WEB_DESKTOP_DEVICE_STOPPED", StringComparison.Ordinal) Then
-                        SilaOfflineDeviceState.SetStopped(store, True)
+                        VelratoOfflineDeviceState.SetStopped(store, True)
                         status.Stopped = True
                         status.Result = "stopped"
                         Exit For
@@ -293,7 +293,7 @@ Public NotInheritable Class SilaOfflineSyncRunner
             End If
             BeginStep(status, options, token, "policy")
             ' Only OnLoss = 1 maps to True. Every other value maps to False.
-            SilaOfflinePolicyFile.Write(store, server.MaxDays, server.OnLoss = 1)
+            VelratoOfflinePolicyFile.Write(store, server.MaxDays, server.OnLoss = 1)
             policyWritten = True
             If options.PrepareUsers AndAlso doRead Then
                 BeginStep(status, options, token, "users")
@@ -320,7 +320,7 @@ Public NotInheritable Class SilaOfflineSyncRunner
             ' is swallowed so the original outcome stands.
             If Not policyWritten AndAlso server.SwitchOn Then
                 Try
-                    SilaOfflinePolicyFile.Write(store, server.MaxDays, server.OnLoss = 1)
+                    VelratoOfflinePolicyFile.Write(store, server.MaxDays, server.OnLoss = 1)
                 Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
                 End Try
             End If
@@ -335,7 +335,7 @@ Public NotInheritable Class SilaOfflineSyncRunner
             End If
         Next
         status.Waiting = pending
-        If SilaOfflineDeviceState.IsStopped(store) Then
+        If VelratoOfflineDeviceState.IsStopped(store) Then
             status.Stopped = True
         End If
         ' Without a fresh snapshot the timestamp comes from the last status file.
@@ -374,7 +374,7 @@ Public NotInheritable Class SilaOfflineSyncRunner
             If bytes Is Nothing Then
                 Return Nothing
             End If
-            Dim obj As JObject = SilaOfflinePolicyFile.ParseObject(StrictUtf8.GetString(bytes))
+            Dim obj As JObject = VelratoOfflinePolicyFile.ParseObject(StrictUtf8.GetString(bytes))
             ' A missing "v" reads as 0 and is treated as unreadable.
             If obj.Value(Of Long)("v") <> 1 Then
                 Return Nothing

@@ -145,7 +145,7 @@ Public NotInheritable Class SilaOfflineUsers
         Try
             Dim bytes = store.ReadProtected(StateFileName)
             If bytes Is Nothing Then Return state
-            Dim root = SilaOfflinePolicyFile.ParseObject(StrictUtf8.GetString(bytes))
+            Dim root = VelratoOfflinePolicyFile.ParseObject(StrictUtf8.GetString(bytes))
             ' Any other version gives an empty state with Known False, and every user is prepared
             ' again.
             If root.Value(Of Long)("v") <> 1 Then Return New PrepareState

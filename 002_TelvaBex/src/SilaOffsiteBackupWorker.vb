@@ -90,23 +90,23 @@ Public NotInheritable Class SilaOffsiteBackupWorker
                 Return Nothing
             End If
 
-            Dim registry = Convert.ToString(SilaConnectionSettings.Company_db)
+            Dim registry = Convert.ToString(VelratoConnectionSettings.Company_db)
             If String.IsNullOrWhiteSpace(registry) Then
                 reason = "قاعدة الشركات غير معروفة."
                 Return Nothing
             End If
 
             Dim builder As New SqlConnectionStringBuilder With {
-                .DataSource = SilaConnectionSettings.server_name,
+                .DataSource = VelratoConnectionSettings.server_name,
                 .InitialCatalog = registry,
                 .ConnectTimeout = 15
             }
             ' An empty sa name means Windows authentication is used.
-            If String.IsNullOrWhiteSpace(SilaConnectionSettings.name_sa) Then
+            If String.IsNullOrWhiteSpace(VelratoConnectionSettings.name_sa) Then
                 builder.IntegratedSecurity = True
             Else
-                builder.UserID = SilaConnectionSettings.name_sa
-                builder.Password = SilaConnectionSettings.pas_sa
+                builder.UserID = VelratoConnectionSettings.name_sa
+                builder.Password = VelratoConnectionSettings.pas_sa
                 builder.IntegratedSecurity = False
             End If
 

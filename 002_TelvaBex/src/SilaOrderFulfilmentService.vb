@@ -104,16 +104,16 @@ Public NotInheritable Class SilaOrderFulfilmentService
         Dim result As New List(Of VelratoOrderLineProgress)()
         ' When the schema is not ready, the result is an empty list rather than an error.
         ' Callers see the same thing as for an order with no qualifying lines.
-        If Not SilaOrderWorkflowSettings.Read(connection, transaction).SchemaReady Then
+        If Not VelratoOrderWorkflowSettings.Read(connection, transaction).SchemaReady Then
             Return result
         End If
 
         ' Production capping applies only when the book type is 17 and work orders are active.
         ' Even then, it is set only on lines whose ItemType is 3.
         Dim productionCap As Boolean =
-            (SilaOrderWorkflowSettings.ReadBook(connection, transaction, orderDocType).BookType =
+            (VelratoOrderWorkflowSettings.ReadBook(connection, transaction, orderDocType).BookType =
                 17) AndAlso
-            SilaOrderWorkflowSettings.WorkOrdersActive(connection, transaction)
+            VelratoOrderWorkflowSettings.WorkOrdersActive(connection, transaction)
         ' ProgressSql leaves only lines with a nonzero ItemID and IsEntajRow 0. Each kind of
         ' link is summed separately, posted (Wait 0) apart from pending (Wait 1). Targets
         ' whose sheet DocumentType is 3 or 4 count negatively. Downstream is unsigned and
@@ -176,7 +176,7 @@ Public NotInheritable Class SilaOrderFulfilmentService
                                    ByVal orderFatoraId As Long) As VelratoOrderProgressSummary
 
         Dim book As SilaOrderWorkflowBook =
-            SilaOrderWorkflowSettings.ReadBook(connection, transaction, orderDocType)
+            VelratoOrderWorkflowSettings.ReadBook(connection, transaction, orderDocType)
         Dim result As New VelratoOrderProgressSummary With {
             .OrderDocType = orderDocType,
             .OrderFatoraID = orderFatoraId,
@@ -193,7 +193,7 @@ Public NotInheritable Class SilaOrderFulfilmentService
 
         ' Request books measure progress by the orders created from them. Billed is left unset
         ' and BillState is None.
-        If SilaOrderWorkflowChain.IsPredecessorType(book.BookType) Then
+        If VelratoOrderWorkflowChain.IsPredecessorType(book.BookType) Then
             result.Fulfilled = activeLines.Sum(
                 Function(item As VelratoOrderLineProgress)
                     ' Each line is clamped to between 0 and Ordered before summing, so
@@ -272,19 +272,19 @@ Public NotInheritable Class SilaOrderFulfilmentService
         ' Checks run in this order: workflow active, book type, header exists, pending,
         ' closed, cancelled, confirmed.
         SilaOrderWorkflowSql.RequireOpen(connection, transaction)
-        If Not SilaOrderWorkflowSettings.IsActiveFor(
+        If Not VelratoOrderWorkflowSettings.IsActiveFor(
             connection, transaction, orderDocType) Then
             Return "دورة الأوامر غير مفعّلة لهذا الدفتر."
         End If
         Dim book As SilaOrderWorkflowBook =
-            SilaOrderWorkflowSettings.ReadBook(connection, transaction, orderDocType)
+            VelratoOrderWorkflowSettings.ReadBook(connection, transaction, orderDocType)
         ' OrderFromRequest requires a request book; every other link kind requires an order
         ' book.
         If targetKind = SilaDocumentLinkKind.OrderFromRequest Then
-            If Not SilaOrderWorkflowChain.IsPredecessorType(book.BookType) Then
+            If Not VelratoOrderWorkflowChain.IsPredecessorType(book.BookType) Then
                 Return "هذا المستند ليس طلبًا تُنشأ منه أوامر."
             End If
-        ElseIf Not SilaOrderWorkflowChain.IsOrderType(book.BookType) Then
+        ElseIf Not VelratoOrderWorkflowChain.IsOrderType(book.BookType) Then
             Return "هذا المستند ليس أمر شراء أو بيع."
         End If
 
@@ -350,7 +350,7 @@ Public NotInheritable Class SilaOrderFulfilmentService
         End If
         ' The billing policy is read once per call and applied to every line.
         Dim policy As VelratoOrderBillingPolicy =
-            SilaOrderWorkflowSettings.BillingPolicy(
+            VelratoOrderWorkflowSettings.BillingPolicy(
                 connection, transaction, orderDocType)
         For Each line As VelratoOrderLineProgress In LineProgress(
             connection, transaction, orderDocType, orderFatoraId)

@@ -34,15 +34,15 @@ Public NotInheritable Class SilaOrderStateService
                                        orderDocType As Long, orderFatoraId As Long) As SilaOrderStateResult
         SilaOrderWorkflowSql.RequireTransaction(connection, transaction)
         Dim result As New SilaOrderStateResult With {.Outcome = SilaOrderCommandOutcome.NoChange}
-        If Not SilaOrderWorkflowSettings.IsActiveFor(connection, transaction, orderDocType) Then
+        If Not VelratoOrderWorkflowSettings.IsActiveFor(connection, transaction, orderDocType) Then
             result.Outcome = SilaOrderCommandOutcome.WorkflowOff
             Return result
         End If
-        Dim nook = SilaOrderWorkflowSettings.ReadBook(connection, transaction, orderDocType)
+        Dim nook = VelratoOrderWorkflowSettings.ReadBook(connection, transaction, orderDocType)
         ' Predecessor types are accepted here as well as order types, while the commands accept
         ' order types only.
-        Dim isPredecessor = SilaOrderWorkflowChain.IsPredecessorType(nook.BookType)
-        If Not isPredecessor AndAlso Not SilaOrderWorkflowChain.IsOrderType(nook.BookType) Then
+        Dim isPredecessor = VelratoOrderWorkflowChain.IsPredecessorType(nook.BookType)
+        If Not isPredecessor AndAlso Not VelratoOrderWorkflowChain.IsOrderType(nook.BookType) Then
             result.Outcome = SilaOrderCommandOutcome.NotAnOrder
             Return result
         End If
@@ -133,7 +133,7 @@ Public NotInheritable Class SilaOrderStateService
         ' The state checks run before the rights check, so an invalid state is reported even to a
         ' user without the right.
         If Not context.Allow(context.ActionKey) Then Return Fail(SilaOrderCommandOutcome.PermissionDenied, "عذرًا... ليست لديك صلاحية تأكيد الأمر.", current)
-        Dim settings = SilaOrderWorkflowSettings.Read(connection, transaction)
+        Dim settings = VelratoOrderWorkflowSettings.Read(connection, transaction)
         ' A limit of 0 turns this check off. The net is compared as an absolute value, so with a
         ' limit of 10000 a net of -12500 also needs large approval.
         If settings.ApprovalLimit > 0D AndAlso Math.Abs(SilaOrderWorkflowSql.ToDec(dr("FatoraAlsafy"))) > settings.ApprovalLimit Then
@@ -218,12 +218,12 @@ Public NotInheritable Class SilaOrderStateService
         SilaOrderWorkflowSql.RequireTransaction(connection, transaction)
         ' When the caller supplies no check, rights come from SilaOrderWorkflowHost.CanExecute.
         Dim context As New CommandContext With {.Allow = If(canExecute, New Func(Of String, Boolean)(AddressOf SilaOrderWorkflowHost.CanExecute))}
-        If Not SilaOrderWorkflowSettings.IsActiveFor(connection, transaction, orderDocType) Then
+        If Not VelratoOrderWorkflowSettings.IsActiveFor(connection, transaction, orderDocType) Then
             context.Result = Fail(SilaOrderCommandOutcome.WorkflowOff, "دورة الأوامر غير مفعّلة لهذا الدفتر.")
             Return context
         End If
-        Dim nook = SilaOrderWorkflowSettings.ReadBook(connection, transaction, orderDocType)
-        If Not SilaOrderWorkflowChain.IsOrderType(nook.BookType) Then
+        Dim nook = VelratoOrderWorkflowSettings.ReadBook(connection, transaction, orderDocType)
+        If Not VelratoOrderWorkflowChain.IsOrderType(nook.BookType) Then
             context.Result = Fail(SilaOrderCommandOutcome.NotAnOrder, "هذا المستند ليس أمر شراء أو بيع.")
             Return context
         End If

@@ -46,8 +46,8 @@ Public NotInheritable Class SilaOrderWorkOrderService
     ''' </summary>
     Public Shared Function EnsureForOrder(connection As SqlConnection, transaction As SqlTransaction, orderSheet As Long, orderFatoraId As Long, actor As Long) As Long
         SilaOrderWorkflowSql.RequireTransaction(connection, transaction)
-        If Not SilaOrderWorkflowSettings.WorkOrdersActive(connection, transaction) OrElse Not LinkColumnsReady(connection, transaction) Then Return 0L
-        Dim book = SilaOrderWorkflowSettings.ReadBook(connection, transaction, orderSheet)
+        If Not VelratoOrderWorkflowSettings.WorkOrdersActive(connection, transaction) OrElse Not LinkColumnsReady(connection, transaction) Then Return 0L
+        Dim book = VelratoOrderWorkflowSettings.ReadBook(connection, transaction, orderSheet)
         If Not book.Exists OrElse Not book.InWorkflow OrElse book.BookType <> SilaDocumentKind.CustomerSaleOrder Then Return 0L
         Dim existing = FindForOrder(connection, transaction, orderSheet, orderFatoraId)
         If existing > 0 Then Return existing
@@ -97,7 +97,7 @@ Public NotInheritable Class SilaOrderWorkOrderService
             itemsText.Append(vbCrLf).Append("الصنف: ").Append(Convert.ToString(row("ItemName"), CultureInfo.InvariantCulture).Trim()).Append("  الكمية: ").Append(SilaOrderWorkflowSql.ToDec(row("LineQty")).ToString("0.###", CultureInfo.CurrentCulture)).Append(" ").Append(Convert.ToString(row("UnitName"), CultureInfo.InvariantCulture).Trim())
         Next
         Dim reason = SilaOrderWorkflowSql.ToLong(SilaOrderWorkflowSql.Scalar(connection, transaction, "SELECT TOP(1) ISNULL(AsasAltahmel,0) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber"))
-        Dim productionStore = ProductionStoreOf(connection, transaction, SilaOrderWorkflowSettings.Read(connection, transaction).ProductionSheet)
+        Dim productionStore = ProductionStoreOf(connection, transaction, VelratoOrderWorkflowSettings.Read(connection, transaction).ProductionSheet)
         ' Falls back to the order's store when the production sheet has no usable store.
         If productionStore <= 0 Then productionStore = SilaOrderWorkflowSql.ToLong(order.Rows(0)("StoreID"))
         Dim issueDate As DateTime? = Nothing
@@ -177,7 +177,7 @@ Public NotInheritable Class SilaOrderWorkOrderService
     ''' الشجرة الدائنة لقيود الإنتاج في سير أمر البيع.
     ''' </summary>
     Friend Shared Function CreditTreeOf(connection As SqlConnection, transaction As SqlTransaction) As Long
-        Dim settings = SilaOrderWorkflowSettings.Read(connection, transaction)
+        Dim settings = VelratoOrderWorkflowSettings.Read(connection, transaction)
         If settings.ProductionCreditTree > 0 Then Return settings.ProductionCreditTree
         ' The configured tree takes precedence. Otherwise the static tree is used, or 0 when
         ' TblTreeStatic is empty.

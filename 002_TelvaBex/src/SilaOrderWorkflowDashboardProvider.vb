@@ -141,7 +141,7 @@ Public NotInheritable Class SilaOrderWorkflowDashboardProvider
         ' Documents counts distinct "type:id" keys, so an invoice with many lines for the same
         ' item counts once.
         Dim topItems = "WITH " & inv & " SELECT TOP(8) N'صنف' AS Kind,ISNULL(MAX(it.ItemName),N'') AS Name," &
-            "CONVERT(decimal(18,3),SUM(" & SilaOrderFulfilmentService.BaseQtySql("h") & "*" & SilaPurchaseAnalysisService.PriceSql("h") & ")) AS Value," &
+            "CONVERT(decimal(18,3),SUM(" & SilaOrderFulfilmentService.BaseQtySql("h") & "*" & VelratoPurchaseAnalysisService.PriceSql("h") & ")) AS Value," &
             "COUNT(DISTINCT CONVERT(varchar(20),i.DocumentType)+':'+CONVERT(varchar(20),i.FatoraID)) AS Documents FROM inv i " &
             "JOIN dbo.TblFatoraHaraka h ON h.DocumentType=i.DocumentType AND h.FatoraID=i.FatoraID LEFT JOIN dbo.TblItem it ON it.ItemID=h.ItemID " &
             "WHERE i.DocumentDate>=@WorkspaceFromDate AND i.DocumentDate<@WorkspaceToDateExclusive AND ISNULL(h.ItemID,0)<>0 AND ISNULL(h.IsEntajRow,0)=0 " &
@@ -294,13 +294,13 @@ Public NotInheritable Class SilaOrderWorkflowDashboardProvider
             .ChartKind = VelratoWorkspaceModuleChartKind.Bar}
         ' The settings check runs before any query, so a disabled side or a disabled workflow
         ' never touches the database.
-        If Not If(Inventory, SilaOrderWorkflowSettings.IsEnabled(Nothing), SilaOrderWorkflowSettings.IsSideEnabled(Purchase, Nothing)) Then
+        If Not If(Inventory, VelratoOrderWorkflowSettings.IsEnabled(Nothing), VelratoOrderWorkflowSettings.IsSideEnabled(Purchase, Nothing)) Then
             snapshot.EmptyMessage = "دورة الأوامر غير مفعّلة في «إعدادات النظام»."
             Return snapshot
         End If
 
         ' Date.Today is read once, so every date parameter in this load shares the same day.
-        Dim dataSet = Await SilaReadOnlyDataLoader.ExecuteDataSetAsync(
+        Dim dataSet = Await VelratoReadOnlyDataLoader.ExecuteDataSetAsync(
             BuildQueries(CLng(OBJ.ToDec(User, Nothing))), Parameters(context, Date.Today), 45, cancellationToken).ConfigureAwait(False)
         Fill(snapshot, dataSet, CanViewAmounts)
         Return snapshot

@@ -24,7 +24,7 @@ Public NotInheritable Class SilaOrderWorkflowRoleCatalog
             ' method.
             Case Else
                 Dim values As New Dictionary(Of String, Integer?)
-                For Each columnName In SilaOrderWorkflowSetupService.GrantColumns
+                For Each columnName In VelratoOrderWorkflowSetupService.GrantColumns
                     values(columnName) = 1
                 Next
                 Return values

@@ -26,7 +26,7 @@ Friend NotInheritable Class SilaOutageDocuments
         Dim Key As String = Builder.DataSource.Trim().ToUpperInvariant() & Chr(0) & Company.Trim().ToUpperInvariant()
         Using Hash As SHA256 = SHA256.Create()
             Dim Hex As String = BitConverter.ToString(Hash.ComputeHash(Encoding.UTF8.GetBytes(Key))).Replace("-", "")
-            Return Path.Combine(SilaBranchProfileStore.Root, "outage", Hex)
+            Return Path.Combine(VelratoBranchProfileStore.Root, "outage", Hex)
         End Using
     End Function
 
@@ -171,7 +171,7 @@ Friend NotInheritable Class SilaOutageDocuments
 
     Public Shared Async Function ReplayAsync(ByVal Company As String, ByVal Source As String) As System.Threading.Tasks.Task
         ' With no branch profile there are no outage folders to replay.
-        If String.IsNullOrWhiteSpace(Source) OrElse String.IsNullOrWhiteSpace(Company) OrElse Not SilaBranchProfileStore.HasAny() Then Return
+        If String.IsNullOrWhiteSpace(Source) OrElse String.IsNullOrWhiteSpace(Company) OrElse Not VelratoBranchProfileStore.HasAny() Then Return
         Await Task.Run(Sub() Replay(Company, Source)).ConfigureAwait(False)
     End Function
 

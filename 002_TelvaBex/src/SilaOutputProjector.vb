@@ -145,7 +145,7 @@ Public NotInheritable Class SilaOutputProjector
         If normalizedMeasure = "account_statement_with_items" Then
             result.ProjectionModel = "AccountStatementWithItems"
             result.TextPayload = SilaResultFormatter.BuildTelegramReportCaption(plan, "")
-            result.PdfResult = SilaAccountStatementWithItemsPdfExporter.Export(dt, plan, logContext)
+            result.PdfResult = VelratoAccountStatementWithItemsPdfExporter.Export(dt, plan, logContext)
             If result.PdfResult IsNot Nothing AndAlso System.IO.File.Exists(result.PdfResult.DocumentPath) Then
                 Return result
             End If

@@ -32,7 +32,7 @@ Public NotInheritable Class SilaPartyService
     Public Shared Function ReadParties(cs As String) As System.Data.DataTable
         ' With the link table present, each side uses the latest current, non-deleted link whose
         ' account is not deleted. Otherwise it falls back to the card's own column.
-        Dim linksReady = SilaPartyLinkService.SchemaReady(cs)
+        Dim linksReady = VelratoPartyLinkService.SchemaReady(cs)
         Dim customerTree = "p.CustomerTreeID"
         Dim supplierTree = "p.SupplierTreeID"
         Dim linkedUnion = ""
@@ -91,7 +91,7 @@ Public NotInheritable Class SilaPartyService
                 If value IsNot Nothing AndAlso Not IsDBNull(value) Then Return System.Convert.ToInt64(value, System.Globalization.CultureInfo.InvariantCulture)
             End Using
         End Using
-        If SilaPartyLinkService.SchemaReady(cs) Then
+        If VelratoPartyLinkService.SchemaReady(cs) Then
             Using con As New SqlConnection(cs)
                 Using cmd As New SqlCommand("SELECT TOP(1) l.PartyID FROM dbo.TblPartyLink l " &
                     "JOIN dbo.TblParty p ON p.PartyID=l.PartyID AND p.Del=0 " &
@@ -227,8 +227,8 @@ Public NotInheritable Class SilaPartyService
             .CustomerTreeID = record.CustomerTreeID, .SupplierTreeID = record.SupplierTreeID,
             .Email = record.Email, .TaxNo = record.TaxNo, .Phone2 = record.Phone2, .Note = record.Note}
         contacts = If(contacts Is Nothing, Nothing, contacts.Copy())
-        Dim bound = SilaWorkspaceAuthorizationService.CurrentUserNumber()
-        Dim expected = SilaWorkspaceAuthorizationService.CurrentPermissionIdentity()
+        Dim bound = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim expected = VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity()
         ' The caller's user number must equal the session's bound user, and a negative bound
         ' number means no session. A save for someone else is refused before any connection opens.
         If bound < 0 OrElse user <> bound Then
@@ -254,8 +254,8 @@ Public NotInheritable Class SilaPartyService
                     ' denies.
                     Dim authorize As System.Func(Of Long, Boolean) =
                         Function(owner As Long)
-                            If SilaWorkspaceAuthorizationService.CurrentUserNumber() <> bound OrElse
-                               SilaWorkspaceAuthorizationService.CurrentPermissionIdentity() <> expected OrElse
+                            If VelratoWorkspaceAuthorizationService.CurrentUserNumber() <> bound OrElse
+                               VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity() <> expected OrElse
                                SilaPermissionPriorPolicyStore.ReadSourceBinding(con, tx) <> priorSource Then
                                 Return False
                             End If
@@ -268,11 +268,11 @@ Public NotInheritable Class SilaPartyService
                             ' access permission, and at least one way to pick customer, supplier
                             ' or general accounts. An edit also needs the legacy ChEditHaraka
                             ' field.
-                            If SilaModuleAccessService.ScopeAvailable("AccountCards") AndAlso
+                            If VelratoModuleAccessService.ScopeAvailable("AccountCards") AndAlso
                                SilaPermissionEvaluator.Evaluate("accountcards.party.access",
                                    New VelratoPermissionContext With {.ResourceKey = "accountcards.party", .OwnerUserNo = owner}, False).ExecuteAllowed AndAlso
-                               (SilaSubLedgerPickPolicy.CanPickType("BarCustomer") OrElse SilaSubLedgerPickPolicy.CanPickType("BarSupplier") OrElse
-                                SilaPartyLinkService.EligibleControls(cs, VelratoSubLedgerPickRole.General, "", "").Count > 0) Then
+                               (VelratoSubLedgerPickPolicy.CanPickType("BarCustomer") OrElse VelratoSubLedgerPickPolicy.CanPickType("BarSupplier") OrElse
+                                VelratoPartyLinkService.EligibleControls(cs, VelratoSubLedgerPickRole.General, "", "").Count > 0) Then
                                 If record.PartyID <> 0 Then Return SilaPermissionEvaluator.CanExecuteLegacyField("ChEditHaraka", False)
                                 Return True
                             End If
@@ -653,9 +653,9 @@ Public NotInheritable Class SilaPartyService
                     savedId = System.Convert.ToInt64(value, System.Globalization.CultureInfo.InvariantCulture)
                 End Using
                 ' Negative account IDs are passed as 0, which means the slot is empty.
-                If SilaPartyLinkService.LinkTableExists(con, tx) Then
-                    SilaPartyLinkService.SyncSlotWithin(con, tx, savedId, "Customer", previousCustomer, Math.Max(record.CustomerTreeID, 0), user)
-                    SilaPartyLinkService.SyncSlotWithin(con, tx, savedId, "Supplier", previousSupplier, Math.Max(record.SupplierTreeID, 0), user)
+                If VelratoPartyLinkService.LinkTableExists(con, tx) Then
+                    VelratoPartyLinkService.SyncSlotWithin(con, tx, savedId, "Customer", previousCustomer, Math.Max(record.CustomerTreeID, 0), user)
+                    VelratoPartyLinkService.SyncSlotWithin(con, tx, savedId, "Supplier", previousSupplier, Math.Max(record.SupplierTreeID, 0), user)
                 End If
 
                 ' Passing Nothing leaves the card's contacts untouched. An empty table would
@@ -742,7 +742,7 @@ Public NotInheritable Class SilaPartyService
             Using tx = con.BeginTransaction(IsolationLevel.Serializable)
                 ' Called before the card's tree columns are cleared, within the same transaction
                 ' as the account deletion at the end.
-                Dim accounts = SilaTreeDeletionService.PartyAccountsForDeletionWithin(con, tx, partyID)
+                Dim accounts = VelratoTreeDeletionService.PartyAccountsForDeletionWithin(con, tx, partyID)
                 Using cmd As New SqlCommand(
                     "UPDATE dbo.TblParty SET Note=LTRIM(ISNULL(Note,N'')+N' [حُذفت البطاقة؛ كانت مرتبطة بحساب العميل '+" &
                     "ISNULL(CONVERT(nvarchar(20),CustomerTreeID),N'-')+N' وحساب المورد '+ISNULL(CONVERT(nvarchar(20),SupplierTreeID),N'-')+N']')," &
@@ -754,13 +754,13 @@ Public NotInheritable Class SilaPartyService
                     ' else runs.
                     If System.Convert.ToInt32(cmd.ExecuteScalar(), System.Globalization.CultureInfo.InvariantCulture) = 0 Then Throw New System.Data.DBConcurrencyException("البطاقة لم تعد متاحة؛ أعد تحميل القائمة.")
                 End Using
-                SilaPartyLinkService.SoftDeleteLinksWithin(con, tx, partyID, user)
+                VelratoPartyLinkService.SoftDeleteLinksWithin(con, tx, partyID, user)
                 Using cmd As New SqlCommand("UPDATE dbo.TblPartyContact SET Del=1,DeleteUser=@user,DeleteDate=CONVERT(date,GETDATE()),DeleteTime=CONVERT(time(7),GETDATE()) WHERE PartyID=@id AND Del=0", con, tx)
                     cmd.Parameters.Add("@id", SqlDbType.BigInt).Value = partyID
                     cmd.Parameters.Add("@user", SqlDbType.BigInt).Value = user
                     cmd.ExecuteNonQuery()
                 End Using
-                SilaTreeDeletionService.DeletePartyAccountsWithin(con, tx, accounts)
+                VelratoTreeDeletionService.DeletePartyAccountsWithin(con, tx, accounts)
                 tx.Commit()
             End Using
         End Using
@@ -889,10 +889,10 @@ Public NotInheritable Class SilaPartyService
         dt.Columns.Add("CurrName", GetType(String))
         If partyID <= 0 Then Return dt
         Dim partyTypeByTree As New Dictionary(Of Long, String)
-        If SilaPartyLinkService.SchemaReady(cs) Then
+        If VelratoPartyLinkService.SchemaReady(cs) Then
             ' Types from links come first. The card's own columns only fill accounts the links did
             ' not type.
-            For Each link In SilaPartyLinkService.GetLinks(cs, partyID, True)
+            For Each link In VelratoPartyLinkService.GetLinks(cs, partyID, True)
                 If Not partyTypeByTree.ContainsKey(link.TreeID) Then partyTypeByTree(link.TreeID) = link.PartyType
             Next
         End If

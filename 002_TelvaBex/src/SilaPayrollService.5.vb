@@ -29,14 +29,14 @@ Partial Public Module SilaPayrollService
         ' -1 means leave the classification untouched. Validation is skipped here and the level is
         ' not written after the save.
         If documentClassification <> -1 Then
-            Dim classificationError As String = SilaDocumentClassificationFamilies.Validate(documentClassification)
+            Dim classificationError As String = VelratoDocumentClassificationFamilies.Validate(documentClassification)
             ' Only a level above 0 needs the DocumentClassification column. A level of 0 is
             ' accepted without it.
             If classificationError = "" AndAlso documentClassification > 0 AndAlso Not OBJ.CheckRecordExsist("SELECT 1 FROM sys.columns WHERE object_id=OBJECT_ID(N'dbo.TblPayrollRun', N'U') AND name=N'DocumentClassification'") Then
                 classificationError = "حدّث حماية المستندات قبل اختيار السرية."
             End If
             If classificationError = "" AndAlso payrollRunId <> 0 Then
-                Dim currentLevel As SilaDocumentClassificationLevel = SilaDocumentClassificationFamilies.ReadLevel("TblPayrollRun", "PayrollRunID", payrollRunId)
+                Dim currentLevel As SilaDocumentClassificationLevel = VelratoDocumentClassificationFamilies.ReadLevel("TblPayrollRun", "PayrollRunID", payrollRunId)
                 ' A level change on an existing run must pass CanClassify. That check gets a flag
                 ' saying whether the run is still Draft, so an approved run may be blocked from
                 ' changing level.
@@ -165,7 +165,7 @@ Partial Public Module SilaPayrollService
         ' The level is written only after the header row exists, because it is keyed by
         ' PayrollRunID.
         If documentClassification <> -1 Then
-            Dim classificationSaveError As String = OBJ.SqlCommand(SilaDocumentClassificationFamilies.HeaderLevelSql("TblPayrollRun", "PayrollRunID", payrollRunId, documentClassification), False)
+            Dim classificationSaveError As String = OBJ.SqlCommand(VelratoDocumentClassificationFamilies.HeaderLevelSql("TblPayrollRun", "PayrollRunID", payrollRunId, documentClassification), False)
             If classificationSaveError.Trim() <> "" Then
                 result.ErrorMessage = classificationSaveError
                 Return result
@@ -419,7 +419,7 @@ Partial Public Module SilaPayrollService
             result.ErrorMessage = runError
             Return result
         End If
-        OBJ.SqlCommand(SilaDocumentClassificationFamilies.RaiseJournalSql("TblPayrollRun", "PayrollRunID", payrollRunId), False)
+        OBJ.SqlCommand(VelratoDocumentClassificationFamilies.RaiseJournalSql("TblPayrollRun", "PayrollRunID", payrollRunId), False)
         Dim lineSql As String =
             "UPDATE TblPayrollLine SET " &
             "QaidID=" & postResult.QaidID & ", " &

@@ -643,7 +643,7 @@ Public NotInheritable Class SilaPdfResultExporter
 
     Private Shared Function IsLongTextCandidate(definition As SilaGenericTableColumn, maxLength As Integer) As Boolean
         Dim fieldName = (If(definition Is Nothing, "", definition.FieldName) & "").Trim().ToLowerInvariant()
-        Dim caption = SilaCanonicalTerms.NormalizeArabic(If(definition Is Nothing, "", definition.Caption) & "").ToLowerInvariant()
+        Dim caption = VelratoCanonicalTerms.NormalizeArabic(If(definition Is Nothing, "", definition.Caption) & "").ToLowerInvariant()
 
         ' Any column holding 28 or more characters counts as long text. Otherwise the field name
         ' or caption must contain one of the listed words.
@@ -663,7 +663,7 @@ Public NotInheritable Class SilaPdfResultExporter
     ''' </summary>
     Private Shared Function ResolveLongTextWidth(definition As SilaGenericTableColumn, maxLength As Integer) As Integer
         Dim fieldName = (If(definition Is Nothing, "", definition.FieldName) & "").Trim().ToLowerInvariant()
-        Dim caption = SilaCanonicalTerms.NormalizeArabic(If(definition Is Nothing, "", definition.Caption) & "").ToLowerInvariant()
+        Dim caption = VelratoCanonicalTerms.NormalizeArabic(If(definition Is Nothing, "", definition.Caption) & "").ToLowerInvariant()
 
         If fieldName.Contains("item_name") OrElse fieldName.Contains("name") OrElse caption.Contains("اسم") Then
             Return If(maxLength >= 45, 360, 320)
@@ -964,7 +964,7 @@ Public NotInheritable Class SilaPdfResultExporter
     ''' "runningbalance" compare equal.
     ''' </summary>
     Private Shared Function NormalizeCaption(value As String) As String
-        Return SilaCanonicalTerms.NormalizeArabic(
+        Return VelratoCanonicalTerms.NormalizeArabic(
                 SilaResultFormatter.NormalizeOutgoingText(value)
             ).ToLowerInvariant() _
              .Replace(" ", "") _

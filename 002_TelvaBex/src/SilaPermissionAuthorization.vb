@@ -632,14 +632,14 @@ Public NotInheritable Class SilaPermissionAuthorization
 
             ' Resolve the action the role row grants under its action contract.
             Dim resolvedRowAction As VelratoPermissionDefinition =
-                SilaPermissionActionContract.ResolveForAuthorization(role, definition)
+                VelratoPermissionActionContract.ResolveForAuthorization(role, definition)
             ' Every prerequisite, plus the resource .view when the row requires it,
             ' must itself be supplied and not user-denied; an incomplete or denied
             ' edge grants nothing.
             Dim branchPrerequisites As New List(Of VelratoPermissionDefinition)(prerequisites)
             ' The .view is added at most once, since a print already carries it. When the catalog
             ' has no .view for the resource, the role contributes no branch.
-            If SilaPermissionActionContract.RequiresViewForAuthorization(role, definition) AndAlso
+            If VelratoPermissionActionContract.RequiresViewForAuthorization(role, definition) AndAlso
                Not branchPrerequisites.Any(Function(item) String.Equals(item.ActionName, "View", StringComparison.OrdinalIgnoreCase)) Then
                 Dim viewDefinition As VelratoPermissionDefinition = SilaPermissionCatalog.Find(resourceKey & ".view")
                 If viewDefinition Is Nothing Then
@@ -708,7 +708,7 @@ Public NotInheritable Class SilaPermissionAuthorization
                                            enforcement As Boolean,
                                            Optional prior As VelratoPriorPolicySnapshot = Nothing) As Boolean
         Dim supplied As VelratoPermissionDefinition =
-            SilaPermissionActionContract.ResolveForAuthorization(role, definition)
+            VelratoPermissionActionContract.ResolveForAuthorization(role, definition)
         ' A role whose contract resolves no definition for the action supplies nothing.
         If supplied Is Nothing Then
             Return False

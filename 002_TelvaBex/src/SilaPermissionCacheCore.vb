@@ -245,7 +245,7 @@ Friend NotInheritable Class SilaPermissionFullGrantCommandStamp
         ' Sorted with the ordinal comparer, so the same keys in any input order give the same
         ' list.
         RequestedKeys = New ReadOnlyCollection(Of String)(
-            SilaPermissionCurrentIntentRules.ScopeKeys(requestedValue, catalogueWideValue) _
+            VelratoPermissionCurrentIntentRules.ScopeKeys(requestedValue, catalogueWideValue) _
             .OrderBy(Function(key) key, StringComparer.Ordinal).ToList())
     End Sub
 

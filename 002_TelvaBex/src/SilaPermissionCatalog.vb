@@ -127,7 +127,7 @@ Public NotInheritable Class SilaPermissionCatalog
 
     Private Shared Function BuildModulePresentations() As List(Of VelratoPermissionModulePresentation)
         ' There is one presentation per entry of SilaAppCatalog.All, in the same order.
-        Return SilaAppCatalog.All.Select(Function(app) ModulePresentation(app.Key, app.Caption, app.Category, app.DisplayOrder, app.IconField)).ToList()
+        Return VelratoAppCatalog.All.Select(Function(app) ModulePresentation(app.Key, app.Caption, app.Category, app.DisplayOrder, app.IconField)).ToList()
     End Function
 
     Private Shared Function ModulePresentation(key As String, caption As String, category As String, displayOrder As Integer, iconField As String) As VelratoPermissionModulePresentation
@@ -919,7 +919,7 @@ Public NotInheritable Class SilaPermissionCatalog
             ' Despite its name, this value is passed as ScopeTag. The column itself becomes both
             ' LicensePermissionName and the legacy field. A fifth table element overrides the
             ' scope, as Restaurant does for the point-of-sale print bridges.
-            Dim licensePermission = If(item.Length > 4, item(4), SilaModuleAccessService.PermissionScope(item(3)))
+            Dim licensePermission = If(item.Length > 4, item(4), VelratoModuleAccessService.PermissionScope(item(3)))
             AddSimpleAction(result, order, item(0), item(1), item(1) & ".access", item(2), "Access", licensePermission, item(3), item(3))
             ' Every entry of this table is key-only under IsKeyOnlyRoleDefinition.
             result(result.Count - 1).BackfillVersion = LegacyBridgeBackfillVersion
@@ -929,20 +929,20 @@ Public NotInheritable Class SilaPermissionCatalog
             If String.Equals(item(3), "BarSilaTelegramBot", StringComparison.OrdinalIgnoreCase) Then result(result.Count - 1).Hidden = True
             If String.Equals(item(3), "BarFixedAssetCenter", StringComparison.OrdinalIgnoreCase) Then result(result.Count - 1).Hidden = True
         Next
-        AddSimpleAction(result, order, "settings", "settings.silaai", "settings.silaai.access", "سيلا AI", "Access", SilaModuleAccessService.PermissionScope(SilaAiPermissionColumn), SilaAiPermissionColumn, SilaAiPermissionColumn)
+        AddSimpleAction(result, order, "settings", "settings.silaai", "settings.silaai.access", "سيلا AI", "Access", VelratoModuleAccessService.PermissionScope(SilaAiPermissionColumn), SilaAiPermissionColumn, SilaAiPermissionColumn)
         result(result.Count - 1).BackfillVersion = SilaAiBridgeBackfillVersion
         AddSimpleAction(result, order, "settings", "settings.websync", "settings.websync.access", "مركز المزامنة",
-                        "Access", SilaModuleAccessService.PermissionScope(WebSyncCenterColumn), WebSyncCenterColumn, WebSyncCenterColumn)
+                        "Access", VelratoModuleAccessService.PermissionScope(WebSyncCenterColumn), WebSyncCenterColumn, WebSyncCenterColumn)
         result(result.Count - 1).BackfillVersion = WebSyncCenterBackfillVersion
         ' The permission key and the resource key are the same string and lack the .access suffix.
         ' This is therefore its own resource, not an action of settings.websync.
         AddSimpleAction(result, order, "settings", "settings.websync.manage", "settings.websync.manage",
-                        "إدارة مركز المزامنة", "Access", SilaModuleAccessService.PermissionScope(WebSyncManageColumn),
+                        "إدارة مركز المزامنة", "Access", VelratoModuleAccessService.PermissionScope(WebSyncManageColumn),
                         WebSyncManageColumn, WebSyncManageColumn)
         result(result.Count - 1).BackfillVersion = WebSyncCenterBackfillVersion
         AddSimpleAction(result, order, "accounting", "accounting.accounttransactions",
                         "accounting.accounttransactions.access", "معاملات الحساب", "Access",
-                        SilaModuleAccessService.PermissionScope(AccountTransactionsColumn),
+                        VelratoModuleAccessService.PermissionScope(AccountTransactionsColumn),
                         AccountTransactionsColumn, AccountTransactionsColumn)
         result(result.Count - 1).BackfillVersion = AccountTransactionsBackfillVersion
         For Each item In New String()() {
@@ -964,7 +964,7 @@ Public NotInheritable Class SilaPermissionCatalog
             Dim licensePermission = item(3)
             ' As in the main table, PermissionScope of the column goes to ScopeTag, and the column
             ' itself goes to the license and legacy fields.
-            AddSimpleAction(result, order, item(0), item(1), item(1) & ".access", item(2), "Access", SilaModuleAccessService.PermissionScope(licensePermission), licensePermission, licensePermission)
+            AddSimpleAction(result, order, item(0), item(1), item(1) & ".access", item(2), "Access", VelratoModuleAccessService.PermissionScope(licensePermission), licensePermission, licensePermission)
             result(result.Count - 1).BackfillVersion = ProjectsAppBridgeBackfillVersion
         Next
         For Each item In New String()() {
@@ -972,7 +972,7 @@ Public NotInheritable Class SilaPermissionCatalog
                 New String() {"projects", "projects.skipbudget", "تجاوز موازنة بنود المشروع", "SkipProjectBudget"}}
             Dim licensePermission = item(3)
             ' ظهر هذان القراران لأول مرة في نشر 1022.
-            AddSimpleAction(result, order, item(0), item(1), item(1) & ".access", item(2), "Access", SilaModuleAccessService.PermissionScope(licensePermission), licensePermission, licensePermission)
+            AddSimpleAction(result, order, item(0), item(1), item(1) & ".access", item(2), "Access", VelratoModuleAccessService.PermissionScope(licensePermission), licensePermission, licensePermission)
             result(result.Count - 1).BackfillVersion = ProjectItemsBridgeBackfillVersion
         Next
         For Each item In New String()() {
@@ -981,22 +981,22 @@ Public NotInheritable Class SilaPermissionCatalog
                 New String() {"branches", "branches.allbranches", "إظهار مستندات كل الفروع", "ShowAllBranches"},
                 New String() {"branches", "branches.reports", "تقارير الفروع", "BarBranchReports"}}
             Dim licensePermission = item(3)
-            AddSimpleAction(result, order, item(0), item(1), item(1) & ".access", item(2), "Access", SilaModuleAccessService.PermissionScope(licensePermission), licensePermission, licensePermission)
+            AddSimpleAction(result, order, item(0), item(1), item(1) & ".access", item(2), "Access", VelratoModuleAccessService.PermissionScope(licensePermission), licensePermission, licensePermission)
             result(result.Count - 1).BackfillVersion = BranchesAppBridgeBackfillVersion
         Next
         AddSimpleAction(result, order, "branches", "branches.switchbranch", "branches.switchbranch.access", "تبديل فرع العمل",
-                        "Access", SilaModuleAccessService.PermissionScope(SwitchWorkBranchColumn), SwitchWorkBranchColumn, SwitchWorkBranchColumn)
+                        "Access", VelratoModuleAccessService.PermissionScope(SwitchWorkBranchColumn), SwitchWorkBranchColumn, SwitchWorkBranchColumn)
         result(result.Count - 1).BackfillVersion = BranchSwitchBackfillVersion
         For Each item In New String()() {
                 New String() {"accountcards", "accountcards.subledgerparties", "الحسابات التحليلية", "BarSubLedgerParties"},
                 New String() {"accounting", "accounting.subledger", "دفتر الأستاذ المساعد", "BarSubLedger"},
                 New String() {"settings", "settings.subledgersetup", "إعداد الأستاذ المساعد", "BarSubLedgerSetup"}}
             Dim licensePermission = item(3)
-            AddSimpleAction(result, order, item(0), item(1), item(1) & ".access", item(2), "Access", SilaModuleAccessService.PermissionScope(licensePermission), licensePermission, licensePermission)
+            AddSimpleAction(result, order, item(0), item(1), item(1) & ".access", item(2), "Access", VelratoModuleAccessService.PermissionScope(licensePermission), licensePermission, licensePermission)
             result(result.Count - 1).BackfillVersion = SubLedgerBridgeBackfillVersion
         Next
         AddSimpleAction(result, order, "accountcards", "accountcards.party", "accountcards.party.access",
-                        "بطاقة الأستاذ المساعد", "Access", SilaModuleAccessService.PermissionScope("BarParty"),
+                        "بطاقة الأستاذ المساعد", "Access", VelratoModuleAccessService.PermissionScope("BarParty"),
                         "BarParty", "BarParty")
         result(result.Count - 1).BackfillVersion = PartyBridgeBackfillVersion
 
@@ -1005,7 +1005,7 @@ Public NotInheritable Class SilaPermissionCatalog
                 New String() {"hospital", "hospital.nursing", "محطة التمريض", "BarHospitalNursing"},
                 New String() {"hospital", "hospital.operations", "العمليات الجراحية", "BarHospitalAmalya"}}
             Dim licensePermission = item(3)
-            AddSimpleAction(result, order, item(0), item(1), item(1) & ".access", item(2), "Access", SilaModuleAccessService.PermissionScope(licensePermission), licensePermission, licensePermission)
+            AddSimpleAction(result, order, item(0), item(1), item(1) & ".access", item(2), "Access", VelratoModuleAccessService.PermissionScope(licensePermission), licensePermission, licensePermission)
             result(result.Count - 1).BackfillVersion = HospitalInpatientBridgeBackfillVersion
         Next
 
@@ -1015,7 +1015,7 @@ Public NotInheritable Class SilaPermissionCatalog
                 New String() {"hospital", "hospital.section.inpatient", "مجموعة الإيواء والعمليات", "RibbonPageGroup_HospitalInpatient"},
                 New String() {"hospital", "hospital.section.inpatientreports", "مجموعة تقارير الإيواء", "RibbonPageGroup_HospitalInpatientReport"}}
             Dim licensePermission = item(3)
-            AddSimpleAction(result, order, item(0), item(1), item(1) & ".access", item(2), "Access", SilaModuleAccessService.PermissionScope(licensePermission), licensePermission, licensePermission)
+            AddSimpleAction(result, order, item(0), item(1), item(1) & ".access", item(2), "Access", VelratoModuleAccessService.PermissionScope(licensePermission), licensePermission, licensePermission)
             result(result.Count - 1).BackfillVersion = HospitalWorkspaceAppsBridgeBackfillVersion
         Next
 
@@ -1117,7 +1117,7 @@ Public NotInheritable Class SilaPermissionCatalog
 
     Private Shared Sub AddFinancialTxnResource(result As List(Of VelratoPermissionDefinition), ByRef order As Integer)
         Const resource = FinancialTxnResourceKey
-        Dim permissionScope = SilaModuleAccessService.PermissionScope(FinancialTxnColumn)
+        Dim permissionScope = VelratoModuleAccessService.PermissionScope(FinancialTxnColumn)
         ' Each row holds the key suffix, caption, action, legacy column, shadow-refinable flag and
         ' hidden-and-derived flag.
         For Each item In New String()() {

@@ -39,7 +39,7 @@ Public NotInheritable Class SilaPermissionDiagnostics
         ' ActivityHidden when the licence includes the module scope, and LicenseUnavailable
         ' when it does not.
         If String.Equals(reason, "ScopeUnavailable", StringComparison.Ordinal) Then
-            reason = If(SilaModuleAccessService.ScopeAvailable(definition.ScopeTag), "ActivityHidden", "LicenseUnavailable")
+            reason = If(VelratoModuleAccessService.ScopeAvailable(definition.ScopeTag), "ActivityHidden", "LicenseUnavailable")
         End If
         Dim allowed = decision IsNot Nothing AndAlso decision.ExecuteAllowed
         ' These reasons show "not available" rather than "denied". LicenseDenied is included
@@ -195,7 +195,7 @@ Public NotInheritable Class SilaPermissionDiagnostics
                     ' new 1 is still reported.
                     If definition.ShadowRefinable AndAlso governedAtSecondSource.Contains(groupNo) Then legacyAllowed = legacyAllowed AndAlso newAllowed
                     If legacyAllowed <> newAllowed Then
-                        report.Differences.Add(New SilaPermissionEquivalenceDifference With {
+                        report.Differences.Add(New VelratoPermissionEquivalenceDifference With {
                             .TargetType = "مجموعة",
                             .TargetID = groupNo,
                             .TargetName = Convert.ToString(If(legacy.Table.Columns.Contains("GroupName"), legacy("GroupName"), groupNo)),
@@ -217,7 +217,7 @@ Public NotInheritable Class SilaPermissionDiagnostics
                 ' هو إضافة وليس فرقاً، لكنه يجب أن يظهر لأنه يتغيّر حين ينسف التفعيل.
                 Dim definition = SilaPermissionCatalog.Find(Convert.ToString(grant("PermissionKey")))
                 Dim fullCaption = If(definition Is Nothing, Convert.ToString(grant("PermissionKey")), If(String.IsNullOrWhiteSpace(definition.FullCaption), definition.Caption, definition.FullCaption))
-                report.Differences.Add(New SilaPermissionEquivalenceDifference With {
+                report.Differences.Add(New VelratoPermissionEquivalenceDifference With {
                     .TargetType = "مستخدم",
                     .TargetID = Convert.ToInt64(grant("UserNo"), Globalization.CultureInfo.InvariantCulture),
                     .TargetName = Convert.ToString(grant("UserName")),

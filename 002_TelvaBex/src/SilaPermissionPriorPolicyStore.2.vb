@@ -66,10 +66,10 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
             ' consent; otherwise the key gets no decision.
             If committedVersions.TryGetValue(definition.ResourceKey, committedVersion) _
                     AndAlso reviewed.Contains(definition.ResourceKey) _
-                    AndAlso SilaPermissionCurrentIntentRules.MayRetarget(
+                    AndAlso VelratoPermissionCurrentIntentRules.MayRetarget(
                         record, loadedVersion, committedVersion) Then
                 allowed(definition.PermissionKey) =
-                    SilaPermissionCurrentIntentRules.RetargetAllowed(
+                    VelratoPermissionCurrentIntentRules.RetargetAllowed(
                         record, managed.Contains(definition.PermissionKey),
                         desired.Contains(definition.PermissionKey))
                 commands(definition.PermissionKey) = record.Fields("cmd")
@@ -217,7 +217,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
                 "SELECT AuditID FROM @inserted;",
                 connection, transaction)
                 auditCommand.Parameters.Add("@actor", SqlDbType.BigInt).Value =
-                    SilaWorkspaceAuthorizationService.CurrentUserNumber()
+                    VelratoWorkspaceAuthorizationService.CurrentUserNumber()
                 auditCommand.Parameters.Add("@group", SqlDbType.BigInt).Value = groupNo
                 ' NewValue records the decision count as invariant text; three decisions store
                 ' "3".
@@ -243,7 +243,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
                         "TargetID"), CultureInfo.InvariantCulture) <> groupNo _
                     OrElse Convert.ToInt64(observedAudits(0)(
                         "ActorUserNo"), CultureInfo.InvariantCulture) <>
-                        SilaWorkspaceAuthorizationService.CurrentUserNumber() _
+                        VelratoWorkspaceAuthorizationService.CurrentUserNumber() _
                     OrElse Convert.ToString(observedAudits(0)(
                         "NewValue"), CultureInfo.InvariantCulture) <>
                         allowed.Count.ToString(CultureInfo.InvariantCulture) Then

@@ -148,7 +148,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
                 If String.Equals(_seedKey, seedKey, StringComparison.Ordinal) AndAlso _seedTable IsNot Nothing Then tables(SeededTable) = _seedTable
             End SyncLock
             If Not tables.ContainsKey(SeededTable) Then
-                Dim diskTable As DataTable = SilaPermissionScopeDiskCache.TryLoad(seedKey)
+                Dim diskTable As DataTable = VelratoPermissionScopeDiskCache.TryLoad(seedKey)
                 If diskTable IsNot Nothing Then
                     tables(SeededTable) = diskTable
                     SyncLock SeedSync
@@ -175,7 +175,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
                     _seedKey = seedKey
                     _seedTable = scopes
                 End SyncLock
-                If fresh Then SilaPermissionScopeDiskCache.Save(seedKey, scopes)
+                If fresh Then VelratoPermissionScopeDiskCache.Save(seedKey, scopes)
             End If
             ReadOnlyTableCaches.Remove(transaction)
         End If

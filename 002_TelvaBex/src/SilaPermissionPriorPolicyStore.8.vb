@@ -162,7 +162,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
 
         Friend Function amph(item As VelratoPermissionDefinition) As Boolean
             ' The action code ampf is passed unchanged to the contract check.
-            Return SilaPermissionActionContract.SupportsDefinition(item, ampf)
+            Return VelratoPermissionActionContract.SupportsDefinition(item, ampf)
         End Function
     End Class
 

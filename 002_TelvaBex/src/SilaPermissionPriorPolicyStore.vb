@@ -26,7 +26,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
         ' Missing input yields no command rather than an error; a caller that asked for a full
         ' grant then fails with FULL_GRANT_NATIVE_COMMAND_REQUIRED.
         If expected Is Nothing OrElse versions Is Nothing Then Return Nothing
-        Dim actor = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim actor = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         Dim session = VelratoSessionContext.Current
         ' A negative number means no current user, and the session must belong to that same user.
         If actor < 0 OrElse session.UserNumber <> actor Then Throw Invalid("CURRENT_INTENT_EDITOR_SESSION_REQUIRED")
@@ -36,7 +36,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
 
     Friend Shared Function CaptureNativeSelectionGrantCommand(expected As SilaPermissionRoleEditStamp, versions As IDictionary(Of String, Integer), requestedKeys As IEnumerable(Of String), prior As SilaPermissionFullGrantCommandStamp) As SilaPermissionFullGrantCommandStamp
         If expected Is Nothing OrElse versions Is Nothing Then Return Nothing
-        Dim scope = SilaPermissionCurrentIntentRules.ScopeKeys(requestedKeys, False)
+        Dim scope = VelratoPermissionCurrentIntentRules.ScopeKeys(requestedKeys, False)
         If prior IsNot Nothing Then
             ' The prior command is checked before it is reused, so a consumed or stale command
             ' cannot be widened.
@@ -47,7 +47,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
             ' stamp covers {A, B}.
             scope.UnionWith(prior.RequestedKeys)
         End If
-        Dim actor = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim actor = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         Dim session = VelratoSessionContext.Current
         AssertCurrentIntentEditorSession(actor, session, session.CacheKey)
         Return New SilaPermissionFullGrantCommandStamp(expected, versions, actor, session, scope, False)
@@ -56,7 +56,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
     Private Shared Sub AssertCurrentIntentEditorSession(actor As Long, session As VelratoSessionContext, sessionKey As String)
         ' Fails if the user changed, the session now belongs to someone else, or the session cache
         ' key differs from the one captured.
-        If actor < 0 OrElse session Is Nothing OrElse actor <> SilaWorkspaceAuthorizationService.CurrentUserNumber() OrElse session.UserNumber <> actor OrElse sessionKey <> session.CacheKey Then Throw Invalid("CURRENT_INTENT_EDITOR_SESSION_CHANGED")
+        If actor < 0 OrElse session Is Nothing OrElse actor <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() OrElse session.UserNumber <> actor OrElse sessionKey <> session.CacheKey Then Throw Invalid("CURRENT_INTENT_EDITOR_SESSION_CHANGED")
     End Sub
 
     Private Shared Sub AssertFullGrantCommand(command As SilaPermissionFullGrantCommandStamp, expected As SilaPermissionRoleEditStamp, versions As IDictionary(Of String, Integer))
@@ -97,7 +97,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
                 If Not hasSeeded Then Return Nothing
             End Using
         End If
-        Dim actor = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim actor = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         Dim session = VelratoSessionContext.Current
         AssertCurrentIntentEditorSession(actor, session, session.CacheKey)
         Dim source = SilaPermissionV2SchemaService.ResolveConnectionString(Nothing)

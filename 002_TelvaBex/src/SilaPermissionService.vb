@@ -50,7 +50,7 @@ Public NotInheritable Class SilaPermissionService
             Return False
         End If
 
-        Dim group As String = DetectRawPermissionGroup(SilaCanonicalTerms.NormalizeArabic(If(userText, "")).ToLowerInvariant())
+        Dim group As String = DetectRawPermissionGroup(VelratoCanonicalTerms.NormalizeArabic(If(userText, "")).ToLowerInvariant())
         ' Text that names no known feature is allowed once the user is logged in.
         If group = "" Then Return True
         If IsFeatureAllowed(session, group) Then Return True
@@ -369,7 +369,7 @@ Public NotInheritable Class SilaPermissionService
 
         Dim domain As String = If(plan.Domain, "").Trim().ToLowerInvariant()
         Dim measure As String = If(plan.Measure, "").Trim().ToLowerInvariant()
-        Dim userText As String = SilaCanonicalTerms.NormalizeArabic(If(plan.UserText, "")).ToLowerInvariant()
+        Dim userText As String = VelratoCanonicalTerms.NormalizeArabic(If(plan.UserText, "")).ToLowerInvariant()
 
         ' Matching is by substring. A measure such as "sales_invoice_profit_report" falls under
         ' invoice, and a domain containing "account" with a measure containing "trial" falls under
@@ -608,7 +608,7 @@ Public NotInheritable Class SilaPermissionService
             If token = "" Then Continue For
             ' Each token is normalized the same way as the caller's text, so token lists may use
             ' any spelling the normalizer folds together.
-            If nText.Contains(SilaCanonicalTerms.NormalizeArabic(token).ToLowerInvariant()) Then Return True
+            If nText.Contains(VelratoCanonicalTerms.NormalizeArabic(token).ToLowerInvariant()) Then Return True
         Next
         Return False
     End Function

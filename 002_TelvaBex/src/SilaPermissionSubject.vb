@@ -36,7 +36,7 @@ Friend NotInheritable Class SilaPermissionSubject
 
     Public Shared Function Current() As SilaPermissionSubject
         ' The snapshot is fetched at first read of Snapshot, not when this subject is built.
-        Return New SilaPermissionSubject(SilaWorkspaceAuthorizationService.CurrentUserNumber(),
+        Return New SilaPermissionSubject(VelratoWorkspaceAuthorizationService.CurrentUserNumber(),
                                          TelvaBexModule.UserDr,
                                          currentUser:=True,
                                          loader:=AddressOf SilaPermissionEvaluator.CurrentSnapshot)

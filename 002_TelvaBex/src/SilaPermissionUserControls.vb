@@ -24,14 +24,14 @@ Public NotInheritable Class SilaPartyCardRouting
 
         ' This branch always returns, so a hidden Sub Ledger never falls through to the plain
         ' account card.
-        If SilaPartyLinkService.SubLedgerHiddenCardItems().Contains(permission) Then
+        If VelratoPartyLinkService.SubLedgerHiddenCardItems().Contains(permission) Then
             ' Typing a hidden Sub Ledger's name IS creating the party — the party register
             ' is the front door, gated behind unlocking the identifier so only licensed
             ' operators reach it.
             If Not SilaPermissionEvaluator.CanExecuteLegacyField("BarParty", True) Then
                 Return 0L
             End If
-            Dim pick = SilaPartyLinkService.EligibleControls(TelvaBexModule.OBJ.SQLconn.ConnectionString, VelratoSubLedgerPickRole.General, "", "") _
+            Dim pick = VelratoPartyLinkService.EligibleControls(TelvaBexModule.OBJ.SQLconn.ConnectionString, VelratoSubLedgerPickRole.General, "", "") _
                 .Where(Function(c) SilaSubLedgerControlService.PartyTypePermission(c.PartyType) = permission).ToList()
             ' Prefer the group under the requested parent. Otherwise use the first eligible group,
             ' and with none return 0.
@@ -44,9 +44,9 @@ Public NotInheritable Class SilaPartyCardRouting
                 ' Cancelling, or closing without a saved party, yields 0, so no account is posted
                 ' against.
                 If dlg.ShowDialog(owner) <> DialogResult.OK OrElse dlg.SavedPartyID <= 0 Then Return 0L
-                Return SilaPartyLinkService.ResolvePostingAccount(TelvaBexModule.OBJ.SQLconn.ConnectionString,
+                Return VelratoPartyLinkService.ResolvePostingAccount(TelvaBexModule.OBJ.SQLconn.ConnectionString,
                                                                   dlg.SavedPartyID, targetGroup.TreeID,
-                                                                  targetGroup.PartyType, SilaPartyLinkService.CurrentUserNumber())
+                                                                  targetGroup.PartyType, VelratoPartyLinkService.CurrentUserNumber())
             End Using
         End If
 
@@ -172,7 +172,7 @@ Public NotInheritable Class SilaPartyFilterUi
     Public Shared Function ApplyPartyLayoutFilter(ByVal idEdit As Control, ByVal nameEdit As ButtonEdit,
                                                   ByVal item As DevExpress.XtraLayout.LayoutControlItem,
                                                   Optional ByVal selected As Action = Nothing) As Boolean
-        Dim isActive As Boolean = SilaPartyLinkService.Active()
+        Dim isActive As Boolean = VelratoPartyLinkService.Active()
         nameEdit.Visible = isActive
         SilaReportDimensions.ApplyLayoutItem(item, isActive)
         ' Clearing both boxes stops the host from reading a stale party id while the filter is
@@ -193,7 +193,7 @@ Public NotInheritable Class SilaPartyFilterUi
             Sub()
                 ' The lock is checked again at click time, because BarParty can be locked after
                 ' the handlers were wired.
-                If Not SilaPartyLinkService.Active() Then Return
+                If Not VelratoPartyLinkService.Active() Then Return
                 Using frm As New FrmSearch
                     frm.Query = "SELECT PartyID AS i,PartyID AS no,PartyName AS name FROM dbo.TblParty WHERE Del=0"
                     frm.ShowDialog(nameEdit.FindForm())
@@ -209,8 +209,8 @@ Public NotInheritable Class SilaPartyFilterUi
             End Sub
         AddHandler nameEdit.ButtonClick,
             Sub(sender, e)
-                If SilaComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-                    SilaComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+                If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+                    VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
                     idEdit.Text = ""
                     nameEdit.Text = ""
                 Else
@@ -221,7 +221,7 @@ Public NotInheritable Class SilaPartyFilterUi
             Sub(sender, e)
                 ' The delete button marks its press in ButtonClick. This consumes the mark, so
                 ' clearing the field does not also open the lookup.
-                If SilaComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
+                If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
                 openLookup()
             End Sub
         AddHandler nameEdit.KeyDown,

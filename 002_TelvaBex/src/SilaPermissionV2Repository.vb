@@ -294,7 +294,7 @@ Public NotInheritable Class SilaPermissionV2Repository
             connection, transaction, groupNo, reviewedResources, expectedVersions, expectedRoleStamp, actionReviewIntents)
         ' The reviewed set may drop stale resources, while cleanup must still cover every requested action-contract module.
         For Each review In actionContracts.Values
-            If Not SilaPermissionActionContract.IncludesSemanticDefinitionSet(
+            If Not VelratoPermissionActionContract.IncludesSemanticDefinitionSet(
                     SilaPermissionCatalog.ResourceDefinitions(review.ResourceKey), review.SemanticVersion, managed) Then
                 Throw New InvalidOperationException("PERMISSION_PRIOR_ACTION_CONTRACT_KEYS_INCOMPLETE")
             End If
@@ -1028,7 +1028,7 @@ Public NotInheritable Class SilaPermissionV2Repository
         Catch
         End Try
         Try
-            SilaWorkspaceAuthorizationService.InvalidateDataScopeCache()
+            VelratoWorkspaceAuthorizationService.InvalidateDataScopeCache()
             scopeCacheInvalidated = True
         Catch
         End Try

@@ -164,7 +164,7 @@ Public NotInheritable Class SilaPermissionV2SchemaService
         Dim connection As String = ResolveConnectionString(connectionString)
         If String.IsNullOrWhiteSpace(connection) Then Return "تعذر تحديد اتصال قاعدة بيانات الصلاحيات."
         ' With the switch off, every call runs the full read-only probe and nothing is cached.
-        If Not SilaStartupPerformanceSwitches.SchemaOnce Then Return EnsureSchema(connection)
+        If Not VelratoStartupPerformanceSwitches.SchemaOnce Then Return EnsureSchema(connection)
 
         Dim cacheKey As String
         ' Example: " server=x;db=y " becomes "SERVER=X;DB=Y|v2", which hashes to 64 hex

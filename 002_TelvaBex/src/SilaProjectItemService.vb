@@ -431,9 +431,9 @@ Public NotInheritable Class SilaProjectItemService
                                       Optional extraCostIds As IList(Of Long) = Nothing,
                                       Optional includeDrafts As Boolean = False) As String
         Dim invoiceBranchFilter = If(branchId > 0L,
-            SilaBranchScope.ReportFilter("f.BranchID", branchId), "")
+            VelratoBranchScope.ReportFilter("f.BranchID", branchId), "")
         Dim qaidBranchFilter = If(branchId > 0L,
-            SilaBranchScope.ReportFilter("n.BranchID", branchId), "")
+            VelratoBranchScope.ReportFilter("n.BranchID", branchId), "")
         Dim expenseRoot As Long = 0
         Dim transferInExpense As Long = 0
         Dim transferOutExpense As Long = 0
@@ -497,7 +497,7 @@ Public NotInheritable Class SilaProjectItemService
                 "WHERE q.ProjectID=@project" & accountCondition &
                 If(includeDrafts, "", " AND ISNULL(q.DocumentWait,0)<>1") &
                 " AND ISNULL(q.Del,0)<>1" & DateFilter("n.DocumentDate", periodFrom, periodTo) & qaidBranchFilter &
-                SilaInvoiceProfitCalculationService.BuildPeriodExpenseExclusion(
+                VelratoInvoiceProfitCalculationService.BuildPeriodExpenseExclusion(
                     "q", transferInExpense, transferOutExpense) &
                 " AND NOT EXISTS(SELECT 1 FROM dbo.TblSheet materialSheet " &
                 "WHERE materialSheet.SheetID=q.DocumentType AND materialSheet.DocumentType IN (15,16))" &

@@ -268,7 +268,7 @@ Public NotInheritable Class SilaProjectService
         ' when a row actually changed from off.
         If enableOnFirst AndAlso firstProject AndAlso
            Scalar(connection, tx, "SELECT CASE WHEN COL_LENGTH(N'dbo.TblProgSetting',N'UseProjects') IS NULL THEN 0 ELSE 1 END") = 1 Then
-            If SilaModuleAccessService.ScopeAvailable("Projects") Then
+            If VelratoModuleAccessService.ScopeAvailable("Projects") Then
                 result.EnabledProjects = Execute(connection, tx, "UPDATE dbo.TblProgSetting SET UseProjects=1 WHERE ISNULL(ProgGroupNo,0)=0 AND ISNULL(UseProjects,0)=0") > 0
             Else
                 ' Nothing is written on this branch. The flag only reports whether a group 0 row

@@ -10,7 +10,7 @@ Public NotInheritable Class SilaProjectStatementPrinter
     End Sub
 
     Public Shared Function BuildReport(ByVal cs As String, ByVal projectId As Long, ByVal periodFrom As Date?, ByVal periodTo As Date?) As RptProjectStatement
-        Dim statement = SilaProjectStatementService.Build(cs, projectId, periodFrom, periodTo)
+        Dim statement = VelratoProjectStatementService.Build(cs, projectId, periodFrom, periodTo)
         Dim values As New RptProjectStatement.ProjectStatementValues()
         ' Header read failures are swallowed, so the report still builds with a blank header.
         ReadFacilityCaptured(values, cs)
@@ -23,25 +23,25 @@ Public NotInheritable Class SilaProjectStatementPrinter
         ' as —.
         values.Period = If(Not periodFrom.HasValue AndAlso Not periodTo.HasValue, "كل الفترات", DateText(periodFrom) & " - " & DateText(periodTo))
         values.SummaryCells = New String() {
-            SilaProjectStatementService.Amount(statement.NetRevenue),
-            SilaProjectStatementService.Amount(statement.TotalCost),
-            SilaProjectStatementService.Amount(statement.NetProfit),
-            If(statement.ProfitMargin.HasValue, SilaProjectStatementService.Percent(statement.ProfitMargin.Value), "—"),
-            SilaProjectStatementService.Amount(statement.Receipts),
-            SilaProjectStatementService.Amount(statement.Payments)}
+            VelratoProjectStatementService.Amount(statement.NetRevenue),
+            VelratoProjectStatementService.Amount(statement.TotalCost),
+            VelratoProjectStatementService.Amount(statement.NetProfit),
+            If(statement.ProfitMargin.HasValue, VelratoProjectStatementService.Percent(statement.ProfitMargin.Value), "—"),
+            VelratoProjectStatementService.Amount(statement.Receipts),
+            VelratoProjectStatementService.Amount(statement.Payments)}
         Dim userName = CurrentUserName()
         ' The user prefix is dropped when no user name is available. The time printed is local.
         values.PrintedBy = (If(userName = "", "", "طبع بواسطة: " & userName & " | ")) &
             DateTime.Now.ToString("yyyy/MM/dd HH:mm", CultureInfo.InvariantCulture)
         Dim numberFormats = VelratoNumberFormat.Capture(cs)
-        SilaProjectNumberOutput.ApplySummary(values, statement, numberFormats)
+        VelratoProjectNumberOutput.ApplySummary(values, statement, numberFormats)
 
         Dim report = New RptProjectStatement()
         report.PrepareReport(values)
         ' Today is captured once so section building and number output use the same date, even
         ' across midnight.
         Dim today = Date.Today
-        report.DataSource = SilaProjectNumberOutput.ApplySections(SilaProjectStatementService.BuildReportSections(statement, today), statement, today, numberFormats)
+        report.DataSource = VelratoProjectNumberOutput.ApplySections(VelratoProjectStatementService.BuildReportSections(statement, today), statement, today, numberFormats)
         SilaNumberDisplayHooks.BindOutput(report, New SilaNumberDisplayHooks.OutputContext(numberFormats, Nothing, Nothing))
         SilaNumberDisplayHooks.PrepareBound(report)
         Return report
@@ -65,7 +65,7 @@ Public NotInheritable Class SilaProjectStatementPrinter
 
     Private Shared Sub ReadFacilityCaptured(ByVal values As RptProjectStatement.ProjectStatementValues, ByVal cs As String)
         Try
-            Dim table = SilaBranchInfoProvider.ReadInfoCaptured(0, cs)
+            Dim table = VelratoBranchInfoProvider.ReadInfoCaptured(0, cs)
             If table Is Nothing OrElse table.Rows.Count = 0 Then Return
             Dim row = table.Rows(0)
             Dim title = Convert.ToString(row("Titel"), CultureInfo.InvariantCulture).Trim()

@@ -43,14 +43,14 @@ Public NotInheritable Class SilaProjectsWorkspaceDashboardProvider
         Dim screen As New ProjectQueryScope With {
             .AmountsAllowed = (context Is Nothing OrElse context.CanViewAmounts),
             .IncludeHidden = CanSeeHiddenProjects(),
-            .InvoiceScope = SilaBranchScope.DocumentCondition("f.BranchID"),
-            .ReceiptScope = SilaBranchScope.DocumentCondition("e.BranchID"),
-            .JournalScope = SilaBranchScope.DocumentCondition("q.BranchID")
+            .InvoiceScope = VelratoBranchScope.DocumentCondition("f.BranchID"),
+            .ReceiptScope = VelratoBranchScope.DocumentCondition("e.BranchID"),
+            .JournalScope = VelratoBranchScope.DocumentCondition("q.BranchID")
         }
         ' A project filter is built only when branch scoping is active. A Nothing picker set
         ' leaves projects unfiltered by branch.
         If screen.InvoiceScope.Length > 0 Then
-            Dim allowed As HashSet(Of Long) = SilaBranchScope.AllowedForPicker()
+            Dim allowed As HashSet(Of Long) = VelratoBranchScope.AllowedForPicker()
             If allowed IsNot Nothing Then
                 Dim visible As List(Of Long) = allowed.Where(Function(id) id > 0).ToList()
                 If TelvaBexModule.CurrentBranchID > 0 Then visible.Add(TelvaBexModule.CurrentBranchID)
@@ -89,7 +89,7 @@ Public NotInheritable Class SilaProjectsWorkspaceDashboardProvider
         ' The exclusion is used only inside the Exp CTE, so it is built only when an expense
         ' root exists.
         If statics.ExpenseRoot > 0 Then
-            statics.Exclusion = SilaInvoiceProfitCalculationService.BuildPeriodExpenseExclusion(
+            statics.Exclusion = VelratoInvoiceProfitCalculationService.BuildPeriodExpenseExclusion(
                 "q", Convert.ToInt64(Number(row, "Commission")), Convert.ToInt64(Number(row, "Discount")))
         End If
         Return statics
@@ -490,7 +490,7 @@ Public NotInheritable Class SilaProjectsWorkspaceDashboardProvider
         Dim scope = CaptureScope(context)
         Dim dimension = ResolveDimension(context, scope.AmountsAllowed)
         ' When the feature is off, a placeholder is returned without running any query.
-        If Not Await SilaProjectSettings.IsEnabledCachedAsync(cancellationToken) Then Return FeatureOffSnapshot()
+        If Not Await VelratoProjectSettings.IsEnabledCachedAsync(cancellationToken) Then Return FeatureOffSnapshot()
         Dim staticsResult As SilaWorkspaceSectionLoadResult = Await LoadStaticsAsync(context, cancellationToken)
         If Not staticsResult.Succeeded Then
             Return New SilaWorkspaceModuleDashboardSnapshot With {.AccentColor = AccentColor(), .MetricsErrorMessage = "تعذر تحميل مؤشرات المشاريع.", .ChartTitle = ChartTitle(dimension), .DetailTitle = DetailTitle()}
@@ -505,7 +505,7 @@ Public NotInheritable Class SilaProjectsWorkspaceDashboardProvider
         Dim untaggedTask = SilaWorkspaceSectionDataLoader.LoadAsync(
             "Projects.Untagged", UntaggedSql(scope, statics), QueryParameters(context),
             String.Empty, cancellationToken)
-        Dim connectionString = SilaFinancialStatementsSchemaService.ResolveConnectionString("")
+        Dim connectionString = VelratoFinancialStatementsSchemaService.ResolveConnectionString("")
         Dim overItemsTask = Task.Run(Function() SilaProjectItemService.OverPlannedItems(connectionString, 5), cancellationToken)
         Dim results = Await Task.WhenAll(figuresTask, untaggedTask)
         Dim figuresResult As SilaWorkspaceSectionLoadResult = results(0)
@@ -570,7 +570,7 @@ Public NotInheritable Class SilaProjectsWorkspaceDashboardProvider
         Dim dimension = ResolveDimension(context, scope.AmountsAllowed)
         ' With the feature off, an empty page is returned. Its page size is at least 1,
         ' defaulting to 100 without a context.
-        If Not Await SilaProjectSettings.IsEnabledCachedAsync(cancellationToken) Then Return New VelratoWorkspaceMovementPage With {.PageIndex = 1, .PageSize = Math.Max(1, If(context Is Nothing, 100, context.PageSize))}
+        If Not Await VelratoProjectSettings.IsEnabledCachedAsync(cancellationToken) Then Return New VelratoWorkspaceMovementPage With {.PageIndex = 1, .PageSize = Math.Max(1, If(context Is Nothing, 100, context.PageSize))}
         Dim staticsResult As SilaWorkspaceSectionLoadResult = Await LoadStaticsAsync(context, cancellationToken)
         ' The paged list has no error slot, so a statics failure is thrown.
         If Not staticsResult.Succeeded Then Throw New InvalidOperationException("تعذر قراءة حسابات المصروفات للمشاريع.")

@@ -728,15 +728,15 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
             Try
                 If OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing Then Return Nothing
 
-                Dim actorValue As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+                Dim actorValue As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
                 Dim snapshot As SilaPermissionSnapshot = SilaPermissionSubject.Current().Snapshot
                 ' Capture fails when the permission snapshot belongs to another user, failed to
                 ' load, had no store, or lacks a source binding.
                 If actorValue < 0 OrElse snapshot Is Nothing OrElse snapshot.UserNo <> actorValue OrElse snapshot.LoadFailed OrElse snapshot.StoreUnavailable OrElse String.IsNullOrWhiteSpace(snapshot.NativeSourceBinding) Then Return Nothing
-                Return New CurrentAuthority(actorValue, OBJ.SQLconn.ConnectionString, SilaWorkspaceAuthorizationService.CurrentPermissionIdentity(), snapshot.NativeSourceBinding)
+                Return New CurrentAuthority(actorValue, OBJ.SQLconn.ConnectionString, VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity(), snapshot.NativeSourceBinding)
             Catch ex As Exception
                 ' Any failure is logged and reported as "no authority" instead of being thrown.
-                SilaFailureDiagnostics.Capture(ex, "settlement.authority.capture", "", Nothing)
+                VelratoFailureDiagnostics.Capture(ex, "settlement.authority.capture", "", Nothing)
                 Return Nothing
             End Try
         End Function
@@ -818,7 +818,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
                     Dim value As Object = command.ExecuteScalar()
                     If value Is Nothing OrElse value Is DBNull.Value OrElse Convert.ToInt64(value) <> branch Then Return False
                 End Using
-                Return SilaBranchScope.BookAllowed(branch)
+                Return VelratoBranchScope.BookAllowed(branch)
             Catch
                 Return False
             End Try
@@ -830,7 +830,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
         ''' comparisons are ordinal.
         ''' </summary>
         Private Function AllowsContext(connection As SqlConnection, transaction As SqlTransaction, context As VelratoPermissionContext, action As String, Optional receiptViewKey As String = "") As Boolean
-            If context Is Nothing OrElse OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing OrElse Actor <> SilaWorkspaceAuthorizationService.CurrentUserNumber() OrElse Not String.Equals(Source, OBJ.SQLconn.ConnectionString, StringComparison.Ordinal) OrElse Not String.Equals(PermissionIdentity, SilaWorkspaceAuthorizationService.CurrentPermissionIdentity(), StringComparison.Ordinal) OrElse Not String.Equals(SourceBinding, SilaPermissionPriorPolicyStore.ReadSourceBinding(connection, transaction), StringComparison.Ordinal) Then Return False
+            If context Is Nothing OrElse OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing OrElse Actor <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() OrElse Not String.Equals(Source, OBJ.SQLconn.ConnectionString, StringComparison.Ordinal) OrElse Not String.Equals(PermissionIdentity, VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity(), StringComparison.Ordinal) OrElse Not String.Equals(SourceBinding, SilaPermissionPriorPolicyStore.ReadSourceBinding(connection, transaction), StringComparison.Ordinal) Then Return False
             ' Without a receipt key the permission key is built from the action. For example,
             ' "Delete" becomes "accounting.journal.delete".
             Return SilaPermissionEvaluator.Evaluate(If(receiptViewKey = "", "accounting.journal." & action.ToLowerInvariant(), receiptViewKey), context, False).ExecuteAllowed
@@ -853,7 +853,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
             ' The resource key is the view key without its last segment. For example, "a.b.view"
             ' gives "a.b".
             If row.IsNull("SaveUser") OrElse Not AllowsContext(connection, transaction, New VelratoPermissionContext() With {.ResourceKey = viewKey.Substring(0, viewKey.LastIndexOf("."c)), .OwnerUserNo = Convert.ToInt64(row("SaveUser")), .SheetID = sheet}, "View", viewKey) Then Return False
-            Dim branch As String = SilaBranchScope.ReportFilter("e.BranchID", "")
+            Dim branch As String = VelratoBranchScope.ReportFilter("e.BranchID", "")
             ' Exactly one undeleted receipt must link this document to the entry within the user's
             ' branch filter.
             Using command As New SqlCommand("SELECT COUNT(*) FROM dbo.TblEsal e WITH(HOLDLOCK) WHERE e.DocumentType=@sheet AND e.EsalID=@document AND e.QaidID=@qaid AND e.Del=0 " & branch, connection, transaction)
@@ -1043,7 +1043,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
                     Return Convert.ToInt32(command.ExecuteScalar()) = 1
                 End Using
             Catch ex As Exception
-                SilaFailureDiagnostics.Capture(ex, "settlement.account.check", "", Nothing)
+                VelratoFailureDiagnostics.Capture(ex, "settlement.account.check", "", Nothing)
                 Return False
             End Try
         End Function
@@ -1054,7 +1054,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
         ''' </summary>
         Friend Function AllowsCashSettlementSources(connection As SqlConnection, transaction As SqlTransaction, sheet As Long, card As Boolean, rows As DataTable) As Boolean
             If rows Is Nothing OrElse Not AllowsNewCashSettlement(connection, transaction, sheet, Actor, card) Then Return False
-            Dim where As String = SilaBranchScope.ReportFilter("q.BranchID", "")
+            Dim where As String = VelratoBranchScope.ReportFilter("q.BranchID", "")
             If where = "" OrElse rows.Rows.Count = 0 Then Return True
             Using command As New SqlCommand("SELECT q.IDNumber FROM dbo.TblQaid q WITH(HOLDLOCK) WHERE q.IDNumber=@id" & where, connection, transaction)
                 Dim id As SqlParameter = command.Parameters.Add("@id", SqlDbType.BigInt)
@@ -1119,7 +1119,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
                 If memo IsNot Nothing AndAlso memo.AllowedIdsRead Then
                     If Not EffectiveBranchMember(memo.AllowedIds, main, raw) Then Return False
                 Else
-                    Dim allowed As List(Of Long) = SilaBranchService.AllowedBranchIds(connection, transaction, Actor)
+                    Dim allowed As List(Of Long) = VelratoBranchService.AllowedBranchIds(connection, transaction, Actor)
                     If memo IsNot Nothing Then
                         memo.AllowedIds = allowed
                         memo.AllowedIdsRead = True
@@ -1128,7 +1128,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
                 End If
             End If
 
-            Dim bookMatches As Boolean = book IsNot Nothing AndAlso book.Table.Columns.Contains("BranchID") AndAlso Not book.IsNull("BranchID") AndAlso Convert.ToInt64(book("BranchID")) = effective AndAlso effective > 0 AndAlso SilaBranchScope.BookAllowed(effective)
+            Dim bookMatches As Boolean = book IsNot Nothing AndAlso book.Table.Columns.Contains("BranchID") AndAlso Not book.IsNull("BranchID") AndAlso Convert.ToInt64(book("BranchID")) = effective AndAlso effective > 0 AndAlso VelratoBranchScope.BookAllowed(effective)
             ' When creating, a branch other than the session branch needs the change-branch right
             ' or a matching, in-scope book branch.
             If creating AndAlso effective <> BranchAtCapture AndAlso Not SilaBranchSession.CanChangeBranch() AndAlso Not bookMatches Then Return False
@@ -1374,7 +1374,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
                 End Using
             End If
             If SilaBranchSession.CanSeeAllBranches() Then Return True
-            Dim allowed As List(Of Long) = SilaBranchService.AllowedBranchIds(connection, transaction, Actor)
+            Dim allowed As List(Of Long) = VelratoBranchService.AllowedBranchIds(connection, transaction, Actor)
             For index As Integer = 0 To allowed.Count - 1
                 If allowed(index) = 0 Then allowed(index) = mainBranch
             Next

@@ -120,12 +120,12 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         Catch ex As SqlException
             ' Diagnostics are captured even when the commit succeeded, but the committed result is
             ' still returned.
-            Dim failure = SilaFailureDiagnostics.Capture(ex, "settlement.commit", "", Nothing)
+            Dim failure = VelratoFailureDiagnostics.Capture(ex, "settlement.commit", "", Nothing)
             If frozenSuccess Then Return frozen
             Dim result = SilaQaidBatchCommitResult.Failure(-1, If(outcomeUnknown, "COMMIT_OUTCOME_UNKNOWN", "SQL_" & ex.Number.ToString(System.Globalization.CultureInfo.InvariantCulture)), "", "")
             result.CapturedReference = failure.Reference : Return result
         Catch ex As Exception
-            Dim failure = SilaFailureDiagnostics.Capture(ex, "settlement.commit", "", Nothing)
+            Dim failure = VelratoFailureDiagnostics.Capture(ex, "settlement.commit", "", Nothing)
             If frozenSuccess Then Return frozen
             Dim result = SilaQaidBatchCommitResult.Failure(-1, If(outcomeUnknown, "COMMIT_OUTCOME_UNKNOWN", "CASH_SETTLEMENT_EXCEPTION"), "", "")
             result.CapturedReference = failure.Reference : Return result

@@ -229,7 +229,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
             Dim probe = line.CloneForSqlWrite()
             probe.Currma = If(creditLine, Math.Max(line.Currma, 1D), 0D)
             probe.Currda = If(creditLine, 0D, Math.Max(line.Currda, 1D))
-            Dim result = SilaQaidLineValidator.Validate(probe, context)
+            Dim result = VelratoQaidLineValidator.Validate(probe, context)
             If result.State <> SilaQaidLineValidationState.Valid Then Return result
         Next
         Return VelratoQaidLineValidationResult.ValidResult()
@@ -258,7 +258,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
                line.Currma <> line.ma OrElse line.Currda <> line.da Then
             Return VelratoQaidLineValidationResult.IncompleteResult("REVALUATION_AMOUNT", "", "Currma")
         End If
-        Return SilaQaidLineValidator.Validate(probe, context)
+        Return VelratoQaidLineValidator.Validate(probe, context)
     End Function
 
     ''' <summary>

@@ -64,7 +64,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
             ' Copied stored rows and the revaluation and opening profiles keep their values as
             ' given and are not normalized.
             If Not copyStoredRows AndAlso revaluationBaseCurrency = 0 AndAlso Not openingProfile Then
-                SilaQaidLineValidator.Normalize(line, validationContext)
+                VelratoQaidLineValidator.Normalize(line, validationContext)
             End If
             If revaluationBaseCurrency > 0 OrElse openingProfile OrElse calculatedCashProfile Then
                 If Not CoerceCurrencyProfileStorage(connection, transaction, line) Then
@@ -88,7 +88,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
                 ValidateOpeningLine(validationLine, validationContext),
                 If(revaluationBaseCurrency > 0,
                    ValidateRevaluationLine(line, validationContext, revaluationBaseCurrency),
-                   SilaQaidLineValidator.Validate(line, validationContext)))
+                   VelratoQaidLineValidator.Validate(line, validationContext)))
             If validation.State <> SilaQaidLineValidationState.Valid Then
                 Return SilaQaidBatchCommitResult.Failure(
                     index, If(validation.ErrorCode, "LINE_INVALID"), validation.ErrorMessage, validation.FocusField)

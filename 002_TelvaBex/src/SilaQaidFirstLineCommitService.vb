@@ -101,8 +101,8 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         End If
 
         ' Normalize runs first, so Validate and the insert both see the normalized values.
-        SilaQaidLineValidator.Normalize(lineToSave, validationContext)
-        Dim validation = SilaQaidLineValidator.Validate(lineToSave, validationContext)
+        VelratoQaidLineValidator.Normalize(lineToSave, validationContext)
+        Dim validation = VelratoQaidLineValidator.Validate(lineToSave, validationContext)
         If validation.State <> SilaQaidLineValidationState.Valid Then
             Return SilaQaidFirstLineCommitResult.Failure(
                 If(validation.ErrorCode, "LINE_INVALID"),

@@ -20,8 +20,8 @@ Friend NotInheritable Class SilaQaidLineSaveCoordinator
 
         ' Normalize changes the draft in place and runs first, so Validate checks the tidied
         ' values.
-        SilaQaidLineValidator.Normalize(draft, context)
-        Dim validation = SilaQaidLineValidator.Validate(draft, context)
+        VelratoQaidLineValidator.Normalize(draft, context)
+        Dim validation = VelratoQaidLineValidator.Validate(draft, context)
         If validation.State = SilaQaidLineValidationState.Empty Then Return VelratoQaidLineSaveResult.EmptyResult()
         If validation.State <> SilaQaidLineValidationState.Valid Then Return VelratoQaidLineSaveResult.Incomplete(validation)
 

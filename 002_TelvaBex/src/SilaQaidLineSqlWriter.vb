@@ -256,7 +256,7 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
                     Dim lockedHeader = SilaQaidDocumentCommandService.ReadManualHeader(connection, tx, identity.QaidID)
                     If Not headerEdits.Matches(lockedHeader) Then Return VelratoQaidLineSaveResult.Failure("", "", "STALE_HEADER")
                     ' The order-column schema must exist before any order is applied.
-                    If Not SilaDocumentLineOrder.IsReady(connection, tx, False) Then Return VelratoQaidLineSaveResult.Failure("", "", "LINE_ORDER_SCHEMA_REQUIRED")
+                    If Not VelratoDocumentLineOrder.IsReady(connection, tx, False) Then Return VelratoQaidLineSaveResult.Failure("", "", "LINE_ORDER_SCHEMA_REQUIRED")
                     Dim branchWitnesses As New List(Of Dictionary(Of String, Long))()
                     For Each draft In ordered
                         ' Every line must belong to the same journal, document and document
@@ -269,7 +269,7 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
                         branchWitnesses.Add(CaptureBranchWitness(connection, tx, draft))
                     Next
                     If Not SilaQaidDocumentCommandService.ApplyHeaderDeltaWithin(connection, tx, authorizedHeader, headerEdits) Then Return VelratoQaidLineSaveResult.Failure("", "", "HEADER_NOT_UPDATED")
-                    SilaDocumentLineOrder.ApplyWithin(connection, tx, False, _expectedDocumentType, identity.QaidID, lineIDs)
+                    VelratoDocumentLineOrder.ApplyWithin(connection, tx, False, _expectedDocumentType, identity.QaidID, lineIDs)
                     For index = 0 To ordered.Count - 1
                         Dim draft = ordered(index)
                         ' Order numbers start at 1. For example, the third line in the list is
@@ -294,7 +294,7 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
                     draft.RequiresReconcile = True
                 Next
             End If
-            SilaFailureDiagnostics.Capture(ex, "SilaQaidLineSqlWriter.SaveLineOrder", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "SilaQaidLineSqlWriter.SaveLineOrder", "", Nothing)
             Return VelratoQaidLineSaveResult.Failure("", "", If(committed, "COMMIT_OUTCOME_UNKNOWN", SilaQaidSqlFailureCode.FromException(ex)))
         End Try
     End Function
@@ -349,7 +349,7 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
         If connection Is Nothing Then Throw New ArgumentNullException(NameOf(connection))
         ' The ORDER BY comes from SilaDocumentLineOrder, so loading uses the same order that
         ' SaveLineOrder writes.
-        Dim command = New SqlCommand(OrderedSelectSql(connection, transaction) & " WHERE a.QaidID=@QaidID ORDER BY " & SilaDocumentLineOrder.OrderSql(connection, transaction, False, "a"), connection, transaction)
+        Dim command = New SqlCommand(OrderedSelectSql(connection, transaction) & " WHERE a.QaidID=@QaidID ORDER BY " & VelratoDocumentLineOrder.OrderSql(connection, transaction, False, "a"), connection, transaction)
         command.Parameters.Add("@QaidID", SqlDbType.BigInt).Value = qaidID
         Return command
     End Function
@@ -544,7 +544,7 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
     Private Shared Function OrderedSelectSql(connection As SqlConnection, transaction As SqlTransaction) As String
         ' This Replace depends on BaseSelectSql beginning with "SELECT a.IDNumber,". Changing
         ' that prefix would silently drop the SilaLineOrder column.
-        Return BaseSelectSql().Replace("SELECT a.IDNumber,", "SELECT " & SilaDocumentLineOrder.ValueSql(connection, transaction) & " AS SilaLineOrder,a.IDNumber,")
+        Return BaseSelectSql().Replace("SELECT a.IDNumber,", "SELECT " & VelratoDocumentLineOrder.ValueSql(connection, transaction) & " AS SilaLineOrder,a.IDNumber,")
     End Function
 
     Private Shared Function BaseSelectSql() As String

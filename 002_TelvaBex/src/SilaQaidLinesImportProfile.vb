@@ -205,7 +205,7 @@ Friend NotInheritable Class SilaQaidLinesImportProfile
                                     context As VelratoImportHostContext,
                                     parentProblems As Dictionary(Of Long, String)) As VelratoImportAccountProposal
         Dim accountField = If(row.HasValue("Account"), "Account", "AccountName")
-        Dim scope As SilaImportAccountInfo = Nothing
+        Dim scope As VelratoImportAccountInfo = Nothing
         If row.HasValue("ParentAccount") Then
             ' The parent column is resolved by its text alone, with no scope.
             Dim parent = lookup.Resolve(row.GetText("ParentAccount"), "", 0L)
@@ -401,8 +401,8 @@ Friend NotInheritable Class SilaQaidLinesImportProfile
         Dim draft = BuildDraft(row, treeID)
         ' Normalize runs before Validate and before ma and da are read. CheckGroups and Save sum
         ' those values to test balance.
-        SilaQaidLineValidator.Normalize(draft, _settings.ValidationContext)
-        Dim validation = SilaQaidLineValidator.Validate(draft, _settings.ValidationContext)
+        VelratoQaidLineValidator.Normalize(draft, _settings.ValidationContext)
+        Dim validation = VelratoQaidLineValidator.Validate(draft, _settings.ValidationContext)
         If validation.State <> SilaQaidLineValidationState.Valid Then
             row.AddError(FieldFor(validation.FocusField), ArabicFor(validation.ErrorCode, validation.ErrorMessage))
         End If

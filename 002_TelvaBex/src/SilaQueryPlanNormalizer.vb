@@ -48,7 +48,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         plan.Version = "1.0"
         plan.UserText = If(plan.UserText, "").Trim()
         plan.IntentType = NormalizeValue(plan.IntentType, "query")
-        plan.Domain = SilaDomainCatalog.NormalizeDomain(plan.Domain, plan.UserText)
+        plan.Domain = VelratoDomainCatalog.NormalizeDomain(plan.Domain, plan.UserText)
 
         If SilaBusinessRules.IsReceiptReportText(plan.UserText) Then
             plan.Domain = "receipts"
@@ -92,7 +92,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         If plan.GroupBy Is Nothing Then plan.GroupBy = New List(Of String)()
         NormalizeStringList(plan.GroupBy)
         If String.Equals(plan.Domain, "sales", StringComparison.Ordinal) AndAlso plan.GroupBy.Count = 0 AndAlso
-           SilaCanonicalTerms.ContainsAny(plan.UserText, {"حسب العميل", "لكل عميل", "بالعميل", "للعملاء"}) Then
+           VelratoCanonicalTerms.ContainsAny(plan.UserText, {"حسب العميل", "لكل عميل", "بالعميل", "للعملاء"}) Then
             plan.GroupBy.Add("customer")
         End If
         If plan.Sort Is Nothing Then plan.Sort = New List(Of VelratoPlanSort)()
@@ -114,8 +114,8 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         ApplySalesInvoiceProfitIntent(plan, logContext)
         ApplyJournalMovementReportIntent(plan, logContext)
 
-        plan.Measure = SilaBusinessMetricsCatalog.NormalizeMeasure(plan.Measure, plan.Domain, plan.Action, plan.UserText, plan.DetailLevel)
-        Dim measureDefinition = SilaBusinessMetricsCatalog.GetDefinition(plan.Measure)
+        plan.Measure = VelratoBusinessMetricsCatalog.NormalizeMeasure(plan.Measure, plan.Domain, plan.Action, plan.UserText, plan.DetailLevel)
+        Dim measureDefinition = VelratoBusinessMetricsCatalog.GetDefinition(plan.Measure)
         If measureDefinition IsNot Nothing Then
             If plan.Domain = "unknown" Then plan.Domain = measureDefinition.Domain
             If String.IsNullOrWhiteSpace(plan.Action) OrElse plan.Action = "lookup" Then plan.Action = measureDefinition.DefaultAction
@@ -235,27 +235,27 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     Private Shared Sub ApplyInventoryValueReportBalanceFilters(plan As SilaQueryPlan)
         If plan Is Nothing Then Return
 
-        Dim normalizedText = SilaCanonicalTerms.NormalizeArabic(If(plan.UserText, "")).ToLowerInvariant()
+        Dim normalizedText = VelratoCanonicalTerms.NormalizeArabic(If(plan.UserText, "")).ToLowerInvariant()
         If normalizedText = "" Then Return
 
-        If SilaCanonicalTerms.ContainsAny(normalizedText, {
+        If VelratoCanonicalTerms.ContainsAny(normalizedText, {
             "الأرصدة السالبة", "الارصدة السالبة", "أرصدة سالبة", "ارصدة سالبة",
             "رصيد سالب", "بالسالب"
         }) Then
             EnsureFilter(plan, "item_balance", "<", "0")
-        ElseIf SilaCanonicalTerms.ContainsAny(normalizedText, {
+        ElseIf VelratoCanonicalTerms.ContainsAny(normalizedText, {
             "الأرصدة الموجبة", "الارصدة الموجبة", "أرصدة موجبة", "ارصدة موجبة",
             "رصيد موجب", "بالموجب"
         }) Then
             EnsureFilter(plan, "item_balance", ">", "0")
-        ElseIf SilaCanonicalTerms.ContainsAny(normalizedText, {
+        ElseIf VelratoCanonicalTerms.ContainsAny(normalizedText, {
             "الأرصدة الصفرية", "الارصدة الصفرية", "أرصدة صفرية", "ارصدة صفرية",
             "رصيد صفر", "الرصيد صفر"
         }) Then
             EnsureFilter(plan, "item_balance", "=", "0")
         End If
 
-        If SilaCanonicalTerms.ContainsAny(normalizedText, {
+        If VelratoCanonicalTerms.ContainsAny(normalizedText, {
             "حد الطلب", "إعادة الطلب", "اعادة الطلب", "عند حد الطلب"
         }) Then
             EnsureFilter(plan, "reorder_needed", "=", "true")
@@ -287,7 +287,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     Private Shared Sub ApplyJournalMovementTextFilters(plan As SilaQueryPlan)
         If plan Is Nothing Then Return
 
-        Dim normalizedText = SilaCanonicalTerms.NormalizeArabic(If(plan.UserText, ""))
+        Dim normalizedText = VelratoCanonicalTerms.NormalizeArabic(If(plan.UserText, ""))
         If normalizedText = "" Then Return
 
         Dim qaidTypeMatch = Regex.Match(
@@ -298,11 +298,11 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             EnsureFilter(plan, "document_type", "=", qaidTypeMatch.Groups(1).Value)
         End If
 
-        If SilaCanonicalTerms.ContainsAny(normalizedText, {U("0627 0644 0645 0639 0644 0642 0629"), U("0645 0639 0644 0642 0629"), U("قيود منتظرة"), U("قيود معلقة")}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalizedText, {U("0627 0644 0645 0639 0644 0642 0629"), U("0645 0639 0644 0642 0629"), U("قيود منتظرة"), U("قيود معلقة")}) Then
             EnsureFilter(plan, "document_wait", "=", "1")
         End If
 
-        If SilaCanonicalTerms.ContainsAny(normalizedText, {U("0627 0644 0645 062d 0630 0648 0641 0629"), U("0645 062d 0630 0648 0641 0629"), U("محذوف")}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalizedText, {U("0627 0644 0645 062d 0630 0648 0641 0629"), U("0645 062d 0630 0648 0641 0629"), U("محذوف")}) Then
             EnsureFilter(plan, "deleted", "=", "1")
         End If
 
@@ -334,7 +334,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             Return
         End If
 
-        Dim accountText = SilaCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, {
+        Dim accountText = VelratoCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, {
             U("0645 062d 0633 0627 0628"),
             U("0639 0646 0020 0627 0644 062d 0633 0627 0628"),
             U("0627 0644 062d 0633 0627 0628"),
@@ -355,19 +355,19 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         Select Case If(measure, "").Trim().ToLowerInvariant()
             Case "slow_moving_items", "stagnant_items", "overstock_slow_moving"
                 For Each semanticTerm In {"راكدة", "راكده", "بطيئة الحركة", "بطيئه الحركه", "بطيئة", "بطيئه"}
-                    semanticTerms.Add(SilaCanonicalTerms.NormalizeArabic(semanticTerm))
+                    semanticTerms.Add(VelratoCanonicalTerms.NormalizeArabic(semanticTerm))
                 Next
             Case "unsold_items"
                 For Each semanticTerm In {"لم تبع", "ما انباعت", "بدون مبيعات", "غير مباعة", "غير مباعه"}
-                    semanticTerms.Add(SilaCanonicalTerms.NormalizeArabic(semanticTerm))
+                    semanticTerms.Add(VelratoCanonicalTerms.NormalizeArabic(semanticTerm))
                 Next
             Case "least_sold_items"
                 For Each semanticTerm In {"الأقل مبيعا", "الاقل مبيعا", "أقل مبيعا", "اقل مبيعا"}
-                    semanticTerms.Add(SilaCanonicalTerms.NormalizeArabic(semanticTerm))
+                    semanticTerms.Add(VelratoCanonicalTerms.NormalizeArabic(semanticTerm))
                 Next
             Case "most_sold_items"
                 For Each semanticTerm In {"الأكثر مبيعا", "الاكثر مبيعا", "أكثر مبيعا", "اكثر مبيعا"}
-                    semanticTerms.Add(SilaCanonicalTerms.NormalizeArabic(semanticTerm))
+                    semanticTerms.Add(VelratoCanonicalTerms.NormalizeArabic(semanticTerm))
                 Next
         End Select
 
@@ -380,7 +380,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             If Not String.Equals(filterItem.Field, "item_name", StringComparison.OrdinalIgnoreCase) Then Continue For
             If Not String.Equals(filterItem.Operator, "contains", StringComparison.OrdinalIgnoreCase) Then Continue For
 
-            Dim normalizedValue = SilaCanonicalTerms.NormalizeArabic(If(filterItem.Value, ""))
+            Dim normalizedValue = VelratoCanonicalTerms.NormalizeArabic(If(filterItem.Value, ""))
             If Not semanticTerms.Contains(normalizedValue) Then Continue For
 
             removedValues.Add(filterItem.Value)
@@ -390,7 +390,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     End Sub
 
     Private Shared Function ExtractInventoryAnalyticsLimit(userText As String) As Integer
-        Dim normalizedText = SilaCanonicalTerms.NormalizeArabic(If(userText, "")).ToLowerInvariant()
+        Dim normalizedText = VelratoCanonicalTerms.NormalizeArabic(If(userText, "")).ToLowerInvariant()
         If normalizedText = "" Then Return 0
 
         Dim match = Regex.Match(
@@ -417,7 +417,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         operatorValue = ""
         value = ""
 
-        Dim normalizedText = SilaCanonicalTerms.NormalizeArabic(If(userText, "")).ToLowerInvariant()
+        Dim normalizedText = VelratoCanonicalTerms.NormalizeArabic(If(userText, "")).ToLowerInvariant()
         If normalizedText = "" Then Return False
 
         Dim match = Regex.Match(
@@ -539,9 +539,9 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         If plan Is Nothing Then Return
         If String.Equals(If(plan.Measure, ""), "item_movement", StringComparison.OrdinalIgnoreCase) Then Return
         If String.Equals(If(plan.Action, ""), "movement", StringComparison.OrdinalIgnoreCase) Then Return
-        If SilaCanonicalTerms.ContainsAny(plan.UserText, {"حركة صنف", "حركة الصنف", "حركة المخزون", "حركة المخزن"}) Then Return
+        If VelratoCanonicalTerms.ContainsAny(plan.UserText, {"حركة صنف", "حركة الصنف", "حركة المخزون", "حركة المخزن"}) Then Return
 
-        Dim normalizedText = SilaCanonicalTerms.NormalizeDigitsToWestern(If(plan.UserText, "")).Trim()
+        Dim normalizedText = VelratoCanonicalTerms.NormalizeDigitsToWestern(If(plan.UserText, "")).Trim()
         If normalizedText = "" Then Return
 
         Dim patterns As String() = {
@@ -584,7 +584,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     Private Shared Sub NormalizeItemCandidate(plan As SilaQueryPlan, logContext As SilaAiLogContext)
         If plan Is Nothing Then Return
         If plan.Entities Is Nothing Then plan.Entities = New SilaPlanEntities()
-        Dim hasExplicitBroadInventoryUniverse = SilaCanonicalTerms.ContainsAny(
+        Dim hasExplicitBroadInventoryUniverse = VelratoCanonicalTerms.ContainsAny(
             plan.UserText,
             {"تقرير", "قائمة", "كشف", "الاصناف", "الأصناف", "كل الاصناف", "كل الأصناف", "جميع الاصناف", "جميع الأصناف"}) OrElse
             SilaBusinessRules.GetRequestedItemFields(plan).Count >= 2
@@ -627,7 +627,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             If hasExplicitBroadInventoryUniverse AndAlso Not requiresExplicitMovementItem Then
                 ' Do not turn "stock report of items" into an exact item filter.
             Else
-                Dim itemCandidate = CleanMovementEntityText(SilaCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, ItemKeywords), True)
+                Dim itemCandidate = CleanMovementEntityText(VelratoCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, ItemKeywords), True)
                 If itemCandidate <> "" Then
                     plan.Entities.Item.Text = itemCandidate
                 End If
@@ -636,7 +636,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
 
         If plan.Entities.Barcode Is Nothing Then plan.Entities.Barcode = New VelratoEntityRef("barcode")
         If Not plan.Entities.Barcode.HasUserValue() Then
-            Dim barcodeCandidate = SilaCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, BarcodeKeywords)
+            Dim barcodeCandidate = VelratoCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, BarcodeKeywords)
             If barcodeCandidate <> "" AndAlso SilaBusinessRules.IsLikelyBarcodeValue(barcodeCandidate) Then
                 plan.Entities.Barcode.Text = barcodeCandidate
             End If
@@ -650,7 +650,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         If plan.Entities.Store.HasUserValue() Then Return
 
         Dim storeCandidate = CleanMovementEntityText(
-            SilaCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, StoreKeywords),
+            VelratoCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, StoreKeywords),
             False)
         If storeCandidate <> "" Then
             plan.Entities.Store.Text = storeCandidate
@@ -666,25 +666,25 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         If measureValue <> "item_movement" AndAlso actionValue <> "movement" Then Return
         If plan.Domain <> "items" AndAlso plan.Domain <> "inventory" Then Return
 
-        Dim normalizedText = SilaCanonicalTerms.NormalizeArabic(If(plan.UserText, ""))
+        Dim normalizedText = VelratoCanonicalTerms.NormalizeArabic(If(plan.UserText, ""))
         If normalizedText = "" Then Return
 
-        If SilaCanonicalTerms.ContainsAny(normalizedText, {"المجمعة", "مجمعة", "تجميعي", "تجميعية"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalizedText, {"المجمعة", "مجمعة", "تجميعي", "تجميعية"}) Then
             EnsureFilter(plan, "inventory_movement_mode", "=", "grouped")
         End If
-        If SilaCanonicalTerms.ContainsAny(normalizedText, {"المنتظرة", "منتظرة", "معلقة", "المعلقة", "انتظار"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalizedText, {"المنتظرة", "منتظرة", "معلقة", "المعلقة", "انتظار"}) Then
             EnsureFilter(plan, "document_wait", "=", "1")
         End If
-        If SilaCanonicalTerms.ContainsAny(normalizedText, {"المحجوزة", "محجوزة", "حجز", "محجوز"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalizedText, {"المحجوزة", "محجوزة", "حجز", "محجوز"}) Then
             EnsureFilter(plan, "reserved", "=", "1")
         End If
 
-        Dim mandobName = CleanInvoiceEntityText(SilaCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, {"المندوب", "مندوب"}))
+        Dim mandobName = CleanInvoiceEntityText(VelratoCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, {"المندوب", "مندوب"}))
         If mandobName <> "" Then
             EnsureFilter(plan, "mandob_name", "contains", mandobName)
         End If
 
-        Dim shippingCompanyName = CleanInvoiceEntityText(SilaCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, {"شركة الشحن", "شركة شحن", "الشحن"}))
+        Dim shippingCompanyName = CleanInvoiceEntityText(VelratoCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, {"شركة الشحن", "شركة شحن", "الشحن"}))
         If shippingCompanyName <> "" Then
             EnsureFilter(plan, "shipping_company_name", "contains", shippingCompanyName)
         End If
@@ -730,7 +730,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         Dim cleaned = (If(userText, "")).Trim()
         If cleaned = "" Then Return ""
 
-        Dim candidate = SilaCanonicalTerms.ExtractTextAfterKeywords(
+        Dim candidate = VelratoCanonicalTerms.ExtractTextAfterKeywords(
             cleaned,
             {"للعميل", "العميل", "للمورد", "المورد", "للحساب", "الحساب"})
         candidate = CleanInvoiceEntityText(candidate)
@@ -776,7 +776,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
                 "",
                 RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant).Trim()
 
-            Dim normalizedCheck = SilaCanonicalTerms.NormalizeArabic(cleaned).Trim()
+            Dim normalizedCheck = VelratoCanonicalTerms.NormalizeArabic(cleaned).Trim()
             If normalizedCheck.StartsWith("في المخزن", StringComparison.OrdinalIgnoreCase) OrElse
                normalizedCheck.StartsWith("داخل المخزن", StringComparison.OrdinalIgnoreCase) OrElse
                normalizedCheck.StartsWith("بالمخزن", StringComparison.OrdinalIgnoreCase) OrElse
@@ -828,7 +828,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         Next
 
         Dim normalizedText = If(plan.UserText, "")
-        If SilaCanonicalTerms.ContainsAny(normalizedText, {"الناقصة", "ناقص", "حد الطلب", "إعادة الطلب", "اعاده الطلب"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalizedText, {"الناقصة", "ناقص", "حد الطلب", "إعادة الطلب", "اعاده الطلب"}) Then
             If EnsureFilter(plan, "reorder_needed", "=", "true") Then
                 appliedFilters.Add(New Dictionary(Of String, Object) From {
                     {"field", "reorder_needed"},
@@ -839,7 +839,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             End If
         End If
 
-        If SilaCanonicalTerms.ContainsAny(normalizedText, {"نفد", "منتهي", "غير متوفر", "بدون رصيد", "رصيدها صفر"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalizedText, {"نفد", "منتهي", "غير متوفر", "بدون رصيد", "رصيدها صفر"}) Then
             If EnsureFilter(plan, "item_balance", "=", "0") Then
                 appliedFilters.Add(New Dictionary(Of String, Object) From {
                     {"field", "item_balance"},
@@ -889,8 +889,8 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             Case "most_sold_items"
                 plan.Sort.Add(New VelratoPlanSort() With {.Field = "sold_qty", .Direction = "desc"})
             Case "item_profitability"
-                Dim normalizedText = SilaCanonicalTerms.NormalizeArabic(If(plan.UserText, "")).ToLowerInvariant()
-                Dim direction = If(SilaCanonicalTerms.ContainsAny(normalizedText, {
+                Dim normalizedText = VelratoCanonicalTerms.NormalizeArabic(If(plan.UserText, "")).ToLowerInvariant()
+                Dim direction = If(VelratoCanonicalTerms.ContainsAny(normalizedText, {
                                       "الأقل ربحا", "الاقل ربحا", "أقل ربحا", "اقل ربحا"
                                   }), "asc", "desc")
                 plan.Sort.Add(New VelratoPlanSort() With {.Field = "profit_value", .Direction = direction})
@@ -914,7 +914,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     End Sub
 
     Private Shared Function HasItemRankingSortIntent(userText As String) As Boolean
-        Dim normalizedText = SilaCanonicalTerms.NormalizeArabic(If(userText, "")).ToLowerInvariant()
+        Dim normalizedText = VelratoCanonicalTerms.NormalizeArabic(If(userText, "")).ToLowerInvariant()
         If normalizedText = "" Then Return False
 
         If normalizedText.Contains("اعلى") OrElse
@@ -995,7 +995,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
 
     Private Shared Function DetectItemTextFilters(userText As String) As List(Of VelratoPlanFilter)
         Dim filters As New List(Of VelratoPlanFilter)()
-        Dim source = SilaCanonicalTerms.NormalizeDigitsToWestern(If(userText, "")).Trim()
+        Dim source = VelratoCanonicalTerms.NormalizeDigitsToWestern(If(userText, "")).Trim()
         If source = "" Then Return filters
 
         Dim itemNameFilter = ExtractItemNameTextFilter(source)
@@ -1033,9 +1033,9 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         Dim rawValue = (If(filterItem.Value, "")).Trim()
         If rawValue = "" Then Return False
 
-        Dim normalizedValue = SilaCanonicalTerms.NormalizeArabic(rawValue).ToLowerInvariant()
+        Dim normalizedValue = VelratoCanonicalTerms.NormalizeArabic(rawValue).ToLowerInvariant()
         Return IsItemTextFilterValueActuallyClause(rawValue) OrElse
-               SilaCanonicalTerms.ContainsAny(
+               VelratoCanonicalTerms.ContainsAny(
                    normalizedValue,
                    {
                        "الأكثر مبيعا", "الاكثر مبيعا", "أكثر مبيعا", "اكثر مبيعا",
@@ -1158,7 +1158,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             If Not match.Success Then Continue For
 
             Dim value = CleanItemTextFilterValue(match.Groups(1).Value)
-            Dim normalizedValue = SilaCanonicalTerms.NormalizeArabic(value).ToLowerInvariant()
+            Dim normalizedValue = VelratoCanonicalTerms.NormalizeArabic(value).ToLowerInvariant()
             If value <> "" AndAlso
                Not IsItemTextFilterValueActuallyClause(value) AndAlso
                Not normalizedValue.StartsWith("التي", StringComparison.OrdinalIgnoreCase) AndAlso
@@ -1201,7 +1201,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     End Function
 
     Private Shared Function IsItemTextFilterValueActuallyClause(value As String) As Boolean
-        Dim normalizedValue = SilaCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant().Trim()
+        Dim normalizedValue = VelratoCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant().Trim()
         If normalizedValue = "" Then Return False
 
         Return normalizedValue.StartsWith("التي", StringComparison.OrdinalIgnoreCase) OrElse
@@ -1238,7 +1238,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant).Trim()
         cleaned = cleaned.Trim(":"c, ","c, "."c, "،"c, ";"c, "؛"c, "-"c).Trim()
 
-        Dim normalizedText = SilaCanonicalTerms.NormalizeArabic(cleaned).ToLowerInvariant()
+        Dim normalizedText = VelratoCanonicalTerms.NormalizeArabic(cleaned).ToLowerInvariant()
         If normalizedText = "لابتوب" OrElse
            normalizedText = "لاب توب" OrElse
            normalizedText = "لاب توب" Then
@@ -1311,7 +1311,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     End Sub
 
     Private Shared Function ExtractCostCenterText(userText As String) As String
-        Dim normalizedText = SilaCanonicalTerms.NormalizeArabic(If(userText, ""))
+        Dim normalizedText = VelratoCanonicalTerms.NormalizeArabic(If(userText, ""))
         If normalizedText = "" Then Return ""
 
         Dim costCenterPrefix = "مركز\s+(?:ال)?(?:تكلفه|كلفه)\s+"
@@ -1334,7 +1334,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     End Function
 
     Private Shared Function CleanCostCenterText(value As String) As String
-        Dim cleaned = SilaCanonicalTerms.NormalizeArabic(If(value, ""))
+        Dim cleaned = VelratoCanonicalTerms.NormalizeArabic(If(value, ""))
         If cleaned = "" Then Return ""
 
         ' Cut off trailing report dimensions that often follow the cost center in prose.
@@ -1353,7 +1353,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     End Function
 
     Private Shared Function StripCostCenterSegment(value As String) As String
-        Dim normalizedValue = SilaCanonicalTerms.NormalizeArabic(If(value, ""))
+        Dim normalizedValue = VelratoCanonicalTerms.NormalizeArabic(If(value, ""))
         If normalizedValue = "" Then Return ""
 
         normalizedValue = Regex.Replace(
@@ -1523,7 +1523,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     Private Shared Sub ApplyReceiptDetailNumberFilters(plan As SilaQueryPlan, logContext As SilaAiLogContext)
         If plan Is Nothing Then Return
 
-        Dim normalizedText = SilaCanonicalTerms.NormalizeArabic(If(plan.UserText, ""))
+        Dim normalizedText = VelratoCanonicalTerms.NormalizeArabic(If(plan.UserText, ""))
         If normalizedText = "" Then Return
 
         Dim amalMatch = Regex.Match(normalizedText, "(?:الرقم\s+الالي|الرقم\s+الآلي|رقم\s+الي|رقم\s+آلي)\s*(\d+)", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
@@ -1541,7 +1541,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     Private Shared Sub ApplyReceiptNumericAndStateFilters(plan As SilaQueryPlan)
         If plan Is Nothing Then Return
 
-        Dim normalizedText = SilaCanonicalTerms.NormalizeArabic(If(plan.UserText, ""))
+        Dim normalizedText = VelratoCanonicalTerms.NormalizeArabic(If(plan.UserText, ""))
         If normalizedText = "" Then Return
 
         Dim documentTypeMatch = Regex.Match(normalizedText, "(?:دفتر|نوع\s+الدفتر)\s+رقم\s*(\d+)", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
@@ -1555,10 +1555,10 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             EnsureFilter(plan, "receipt_id_to", "<=", receiptRangeMatch.Groups(2).Value)
         End If
 
-        If SilaCanonicalTerms.ContainsAny(normalizedText, {"المنتظرة", "منتظرة", "انتظار", "المعلقة", "معلقة", "المعلق", "معلق"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalizedText, {"المنتظرة", "منتظرة", "انتظار", "المعلقة", "معلقة", "المعلق", "معلق"}) Then
             EnsureFilter(plan, "document_wait", "=", "1")
         End If
-        If SilaCanonicalTerms.ContainsAny(normalizedText, {"المحذوفة", "محذوفة", "المحذوف"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalizedText, {"المحذوفة", "محذوفة", "المحذوف"}) Then
             EnsureFilter(plan, "deleted", "=", "1")
         End If
 
@@ -1614,10 +1614,10 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         Dim cleaned = (If(userText, "")).Trim()
         If cleaned = "" Then Return ""
 
-        Dim amountSource = SilaCanonicalTerms.ExtractTextAfterKeywords(
+        Dim amountSource = VelratoCanonicalTerms.ExtractTextAfterKeywords(
             cleaned,
             {"إيصالات الحساب", "ايصالات الحساب", "إيصالات حساب", "ايصالات حساب", "تقرير إيصالات الحساب", "تقرير ايصالات الحساب", "الحساب", "حساب"})
-        Dim normalized = SilaCanonicalTerms.NormalizeArabic(If(amountSource <> "", amountSource, cleaned))
+        Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(amountSource <> "", amountSource, cleaned))
 
         Dim datePairPattern = "(?:من\s+)?\d{4}[-/]\d{1,2}[-/]\d{1,2}\s*(?:الى|إلى|الي|لغاية|حتي|حتى)\s*\d{4}[-/]\d{1,2}[-/]\d{1,2}"
         normalized = Regex.Replace(normalized, datePairPattern, " ", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
@@ -1635,7 +1635,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         }
 
         For Each filler In removable
-            Dim normalizedFiller = SilaCanonicalTerms.NormalizeArabic(filler)
+            Dim normalizedFiller = VelratoCanonicalTerms.NormalizeArabic(filler)
             If Not String.IsNullOrWhiteSpace(normalizedFiller) Then
                 normalized = Regex.Replace(normalized, "(^|\s)" & Regex.Escape(normalizedFiller) & "(\s|$)", " ", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
             End If
@@ -1742,7 +1742,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     Private Shared Sub ApplySalesInvoiceProfitIntent(plan As SilaQueryPlan, logContext As SilaAiLogContext)
         If plan Is Nothing Then Return
 
-        Dim normalizedText = SilaCanonicalTerms.NormalizeArabic(If(plan.UserText, "")).Trim()
+        Dim normalizedText = VelratoCanonicalTerms.NormalizeArabic(If(plan.UserText, "")).Trim()
         If normalizedText = "" OrElse Not LooksLikeSalesInvoiceProfitReportText(normalizedText) Then Return
 
         If plan.Entities Is Nothing Then plan.Entities = New SilaPlanEntities()
@@ -1774,7 +1774,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         ApplySalesInvoiceProfitTextFilters(plan, logContext)
         NormalizeInvoiceEntityCandidates(plan, logContext)
         If plan.Entities IsNot Nothing AndAlso plan.Entities.Item IsNot Nothing AndAlso Not plan.Entities.Item.HasUserValue() Then
-            Dim itemText = CleanInvoiceEntityText(SilaCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, ItemKeywords))
+            Dim itemText = CleanInvoiceEntityText(VelratoCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, ItemKeywords))
             If itemText <> "" Then
                 plan.Entities.Item.Text = itemText
                 AddNeedResolution(plan, "item")
@@ -1786,19 +1786,19 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         Dim cleaned = If(normalizedText, "")
         If cleaned = "" Then Return False
 
-        If SilaCanonicalTerms.ContainsAny(cleaned,
+        If VelratoCanonicalTerms.ContainsAny(cleaned,
                                           {"حساب الأرباح والخسائر", "حساب الارباح والخسائر",
                                            "الأرباح والخسائر", "الارباح والخسائر",
                                            "حساب المتاجرة", "تحليل حساب", "حركة حساب", "كشف حساب"}) Then
             Return False
         End If
 
-        If Not SilaCanonicalTerms.ContainsAny(cleaned,
+        If Not VelratoCanonicalTerms.ContainsAny(cleaned,
                                               {"ارباح", "أرباح", "الارباح", "الأرباح", "ربح", "الربح", "هامش ربح", "هامش الربح", "profit"}) Then
             Return False
         End If
 
-        Return SilaCanonicalTerms.ContainsAny(cleaned,
+        Return VelratoCanonicalTerms.ContainsAny(cleaned,
                                               {"فواتير المبيعات", "فاتورة المبيعات", "فواتير مبيعات", "فاتورة مبيعات", "المبيعات", "مبيعات", "فواتير"})
     End Function
 
@@ -1815,7 +1815,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             End If
         Next
 
-        Dim normalizedText = SilaCanonicalTerms.NormalizeArabic(If(plan.UserText, ""))
+        Dim normalizedText = VelratoCanonicalTerms.NormalizeArabic(If(plan.UserText, ""))
         If normalizedText = "" Then Return
 
         Dim itemIdMatch = Regex.Match(
@@ -1826,13 +1826,13 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             EnsureFilter(plan, "item_id", "=", itemIdMatch.Groups(1).Value)
         End If
 
-        Dim mandobName = CleanInvoiceEntityText(SilaCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, {"المندوب", "مندوب"}))
+        Dim mandobName = CleanInvoiceEntityText(VelratoCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, {"المندوب", "مندوب"}))
         If mandobName <> "" Then
             EnsureFilter(plan, "mandob_name", "contains", mandobName)
             EnsureFilter(plan, "invoice_account_role", "=", "mandob")
         End If
 
-        Dim shippingCompanyName = CleanInvoiceEntityText(SilaCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, {"شركة الشحن", "شركة شحن", "الشحن"}))
+        Dim shippingCompanyName = CleanInvoiceEntityText(VelratoCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, {"شركة الشحن", "شركة شحن", "الشحن"}))
         If shippingCompanyName <> "" Then
             EnsureFilter(plan, "shipping_company_name", "contains", shippingCompanyName)
         End If
@@ -1934,7 +1934,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     End Function
 
     Private Shared Function MapSalesInvoiceProfitColumnToken(token As String) As String
-        Dim normalizedToken = SilaCanonicalTerms.NormalizeArabic(If(token, "")).ToLowerInvariant()
+        Dim normalizedToken = VelratoCanonicalTerms.NormalizeArabic(If(token, "")).ToLowerInvariant()
         If normalizedToken = "" Then Return ""
 
         If normalizedToken.Contains("رقم داخلي") OrElse normalizedToken.Contains("fatoraid") Then Return "invoice_id"
@@ -1963,11 +1963,11 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     End Function
 
     Private Shared Function LooksLikeExplicitInvoiceSheetRequest(userText As String) As Boolean
-        Dim normalizedText = SilaCanonicalTerms.NormalizeArabic(If(userText, ""))
+        Dim normalizedText = VelratoCanonicalTerms.NormalizeArabic(If(userText, ""))
         If normalizedText = "" Then Return False
 
         Return Regex.IsMatch(normalizedText, "(?:دفتر|نوع\s+الدفتر)\s+(?:رقم\s*)?\d+", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant) OrElse
-               SilaCanonicalTerms.ContainsAny(normalizedText, {"دفتر فاتورة", "دفتر فواتير", "دفتر المبيعات", "دفتر المشتريات"})
+               VelratoCanonicalTerms.ContainsAny(normalizedText, {"دفتر فاتورة", "دفتر فواتير", "دفتر المبيعات", "دفتر المشتريات"})
     End Function
 
     Private Shared Function ExtractRequestedInvoiceMovementColumns(userText As String, logContext As SilaAiLogContext) As List(Of String)
@@ -1988,7 +1988,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
                 source,
                 "(?:بعمود|بالأعمدة|بالاعمدة|أريد\s+فقط|اريد\s+فقط|فقط)\s+(.+)$",
                 RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
-            If freeColumns.Success AndAlso SilaCanonicalTerms.ContainsAny(source, {"فاتورة", "فواتير", "حركة فواتير"}) Then
+            If freeColumns.Success AndAlso VelratoCanonicalTerms.ContainsAny(source, {"فاتورة", "فواتير", "حركة فواتير"}) Then
                 rawColumnsText = freeColumns.Groups(1).Value
             End If
         End If
@@ -2024,7 +2024,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     End Function
 
     Private Shared Function CleanInvoiceMovementColumnToken(rawToken As String) As String
-        Dim token = SilaCanonicalTerms.NormalizeArabic(If(rawToken, "")).Trim()
+        Dim token = VelratoCanonicalTerms.NormalizeArabic(If(rawToken, "")).Trim()
         Dim columnCuePattern = "^(?:و|ب)?(?:عمود|العمود|اعمدة|الأعمدة|الاعمدة|المطلوبة|مطلوبة|اظهر|اعرض|اريد|أريد|فقط)\s+"
 
         token = Regex.Replace(
@@ -2037,7 +2037,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     End Function
 
     Private Shared Function MapInvoiceMovementColumnToken(token As String) As String
-        Dim normalizedToken = SilaCanonicalTerms.NormalizeArabic(If(token, "")).ToLowerInvariant()
+        Dim normalizedToken = VelratoCanonicalTerms.NormalizeArabic(If(token, "")).ToLowerInvariant()
         If normalizedToken = "" Then Return ""
 
         If normalizedToken.Contains("رقم داخلي") OrElse normalizedToken.Contains("الرقم الالي") OrElse normalizedToken.Contains("fatoraid") Then Return "invoice_id"
@@ -2122,7 +2122,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     Private Shared Sub ApplyInvoiceDetailNumberFilters(plan As SilaQueryPlan, logContext As SilaAiLogContext)
         If plan Is Nothing Then Return
 
-        Dim normalizedText = SilaCanonicalTerms.NormalizeArabic(If(plan.UserText, ""))
+        Dim normalizedText = VelratoCanonicalTerms.NormalizeArabic(If(plan.UserText, ""))
         If normalizedText = "" Then Return
 
         Dim amalMatch = Regex.Match(normalizedText, "(?:الرقم\s+الالي|الرقم\s+الآلي|رقم\s+الي|رقم\s+آلي)\s*(\d+)", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
@@ -2141,7 +2141,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     Private Shared Sub ApplyInvoiceNumericAndStateFilters(plan As SilaQueryPlan, logContext As SilaAiLogContext)
         If plan Is Nothing Then Return
 
-        Dim normalizedText = SilaCanonicalTerms.NormalizeArabic(If(plan.UserText, ""))
+        Dim normalizedText = VelratoCanonicalTerms.NormalizeArabic(If(plan.UserText, ""))
         If normalizedText = "" Then Return
 
         Dim documentTypeMatch = Regex.Match(normalizedText, "(?:دفتر|نوع\s+الدفتر)\s+رقم\s*(\d+)", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
@@ -2155,7 +2155,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             EnsureFilter(plan, "invoice_id_to", "<=", invoiceRangeMatch.Groups(2).Value)
         End If
 
-        If SilaCanonicalTerms.ContainsAny(normalizedText, {"السداد", "تاريخ السداد"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalizedText, {"السداد", "تاريخ السداد"}) Then
             EnsureFilter(plan, "invoice_date_scope", "=", "sadad")
         End If
 
@@ -2164,13 +2164,13 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             EnsureFilter(plan, "invoice_overdue_days", ">=", overdueDaysMatch.Groups(1).Value)
         End If
 
-        If SilaCanonicalTerms.ContainsAny(normalizedText, {"المنتظرة", "منتظرة", "انتظار"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalizedText, {"المنتظرة", "منتظرة", "انتظار"}) Then
             EnsureFilter(plan, "document_wait", "=", "1")
         End If
-        If SilaCanonicalTerms.ContainsAny(normalizedText, {"المحجوزة", "محجوزة", "حجز", "محجوز"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalizedText, {"المحجوزة", "محجوزة", "حجز", "محجوز"}) Then
             EnsureFilter(plan, "reserved", "=", "1")
         End If
-        If SilaCanonicalTerms.ContainsAny(normalizedText, {"المحذوفة", "محذوفة", "المحذوف"}) Then
+        If VelratoCanonicalTerms.ContainsAny(normalizedText, {"المحذوفة", "محذوفة", "المحذوف"}) Then
             EnsureFilter(plan, "deleted", "=", "1")
         End If
     End Sub
@@ -2183,7 +2183,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         If plan.Entities.Account Is Nothing Then plan.Entities.Account = New VelratoEntityRef("account")
         If plan.Entities.Store Is Nothing Then plan.Entities.Store = New VelratoEntityRef("store")
 
-        Dim accountName = CleanInvoiceEntityText(SilaCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, {"المندوب", "مندوب"}))
+        Dim accountName = CleanInvoiceEntityText(VelratoCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, {"المندوب", "مندوب"}))
         If accountName <> "" Then
             plan.Entities.Account.Text = accountName
             plan.Entities.Account.EntityType = "account"
@@ -2203,7 +2203,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         End If
 
         If Not plan.Entities.Store.HasUserValue() Then
-            Dim storeName = CleanInvoiceEntityText(SilaCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, StoreKeywords))
+            Dim storeName = CleanInvoiceEntityText(VelratoCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, StoreKeywords))
             If storeName <> "" Then
                 plan.Entities.Store.Text = storeName
                 plan.Entities.Store.EntityType = "store"
@@ -2213,7 +2213,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             AddNeedResolution(plan, "store")
         End If
 
-        Dim shippingCompanyName = CleanInvoiceEntityText(SilaCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, {"شركة الشحن", "شركة شحن", "الشحن"}))
+        Dim shippingCompanyName = CleanInvoiceEntityText(VelratoCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, {"شركة الشحن", "شركة شحن", "الشحن"}))
         If shippingCompanyName <> "" Then
             EnsureFilter(plan, "shipping_company_name", "contains", shippingCompanyName)
         End If
@@ -2229,7 +2229,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         Dim cleaned = (If(userText, "")).Trim()
         If cleaned = "" Then Return ""
 
-        Dim accountText = SilaCanonicalTerms.ExtractTextAfterKeywords(
+        Dim accountText = VelratoCanonicalTerms.ExtractTextAfterKeywords(
             cleaned,
             {"فواتير الحساب", "فواتير حساب", "تقرير فواتير الحساب",
              "فواتير العميل", "فواتير عميل", "تقرير فواتير العميل",
@@ -2237,7 +2237,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
              "الحساب", "حساب", "العميل", "عميل", "المورد", "مورد"})
 
         If accountText = "" AndAlso SilaBusinessRules.IsInvoiceDetailBatchRequestText(cleaned) Then
-            Dim batchSource = SilaCanonicalTerms.ExtractTextAfterKeywords(
+            Dim batchSource = VelratoCanonicalTerms.ExtractTextAfterKeywords(
                 cleaned,
                 {"فواتير", "الفواتير"})
             If String.IsNullOrWhiteSpace(batchSource) Then batchSource = cleaned
@@ -2271,7 +2271,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     End Function
 
     Private Shared Function CleanInvoiceEntityText(value As String) As String
-        Dim cleaned = SilaCanonicalTerms.NormalizeArabic(If(value, ""))
+        Dim cleaned = VelratoCanonicalTerms.NormalizeArabic(If(value, ""))
         If cleaned = "" Then Return ""
 
         cleaned = StripCostCenterSegment(cleaned)
@@ -2297,7 +2297,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         }
 
         For Each noise In invoiceNoise
-            Dim normalizedNoise = SilaCanonicalTerms.NormalizeArabic(noise)
+            Dim normalizedNoise = VelratoCanonicalTerms.NormalizeArabic(noise)
             If Not String.IsNullOrWhiteSpace(normalizedNoise) Then
                 cleaned = Regex.Replace(cleaned, "(^|\s)" & Regex.Escape(normalizedNoise) & "(\s|$)", " ", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
             End If
@@ -2439,10 +2439,10 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         If plan Is Nothing Then Return False
         If String.Equals(If(plan.Measure, ""), "account_statement_with_items", StringComparison.OrdinalIgnoreCase) Then Return True
 
-        Dim normalizedText = SilaCanonicalTerms.NormalizeArabic(If(plan.UserText, ""))
+        Dim normalizedText = VelratoCanonicalTerms.NormalizeArabic(If(plan.UserText, ""))
         If normalizedText = "" Then Return False
 
-        Return SilaCanonicalTerms.ContainsAny(normalizedText, {
+        Return VelratoCanonicalTerms.ContainsAny(normalizedText, {
             U("0628 0627 0644 0623 0635 0646 0627 0641"),
             U("0628 0627 0644 0627 0635 0646 0627 0641"),
             U("0645 0639 0020 0627 0644 0623 0635 0646 0627 0641"),
@@ -2463,7 +2463,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         Dim measureValue = (If(plan.Measure, "")).Trim().ToLowerInvariant()
         Dim isBroadReportRequest = Not (queryShape = "single_lookup" OrElse queryShape = "statement" OrElse actionValue = "balance" OrElse actionValue = "statement" OrElse actionValue = "movement" OrElse
                                         measureValue = "account_balance" OrElse measureValue = "account_statement" OrElse measureValue = "account_statement_with_items") AndAlso
-                                   (SilaCanonicalTerms.ContainsAny(plan.UserText, AccountGenericReportCues) OrElse
+                                   (VelratoCanonicalTerms.ContainsAny(plan.UserText, AccountGenericReportCues) OrElse
                                     (queryShape <> "" AndAlso Not String.Equals(queryShape, "single_lookup", StringComparison.OrdinalIgnoreCase) AndAlso Not String.Equals(queryShape, "statement", StringComparison.OrdinalIgnoreCase)))
 
         If plan.Entities.Customer IsNot Nothing AndAlso plan.Entities.Customer.HasUserValue() Then
@@ -2490,7 +2490,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         End If
 
         If Not isBroadReportRequest AndAlso Not plan.Entities.Account.HasUserValue() Then
-            Dim candidate = SilaCanonicalTerms.ExtractTextAfterKeywords(
+            Dim candidate = VelratoCanonicalTerms.ExtractTextAfterKeywords(
                 plan.UserText,
                 {"كشف حساب", "بيان حساب", "حركة حساب", "رصيد", "الحساب", "حساب", "العميل", "عميل", "المورد", "مورد"})
             candidate = StripCostCenterSegment(candidate)
@@ -2546,7 +2546,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         End If
 
         Dim groupScopeValue = SilaBusinessRules.DetectAccountGroupScopeValue(plan.UserText)
-        Dim isBroadReportRequest = SilaCanonicalTerms.ContainsAny(
+        Dim isBroadReportRequest = VelratoCanonicalTerms.ContainsAny(
             plan.UserText,
             {"تقرير", "حسابات", "أرصدة", "ارصدة", "كشف أرصدة", "كشف ارصدة"})
         If groupScopeValue <> "" AndAlso isBroadReportRequest Then
@@ -2577,12 +2577,12 @@ Public NotInheritable Class SilaQueryPlanNormalizer
 
     Private Shared Function BuildCustomerContactRequestedFields(userText As String) As List(Of String)
         Dim fields As New List(Of String) From {"customer_name"}
-        If SilaCanonicalTerms.ContainsAny(userText, {"جوال", "جوالات", "موبايل"}) Then
+        If VelratoCanonicalTerms.ContainsAny(userText, {"جوال", "جوالات", "موبايل"}) Then
             fields.Add("customer_mobile")
         Else
             fields.Add("customer_phone")
         End If
-        If SilaCanonicalTerms.ContainsAny(userText, {"عنوان", "العنوان", "عناوين"}) Then
+        If VelratoCanonicalTerms.ContainsAny(userText, {"عنوان", "العنوان", "عناوين"}) Then
             fields.Add("customer_address")
         End If
         Return fields
@@ -2700,23 +2700,23 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     End Function
 
     Private Shared Function NormalizeAction(value As String, userText As String) As String
-        Dim normalizedValue = SilaCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant()
+        Dim normalizedValue = VelratoCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant()
         If normalizedValue <> "" Then
             For Each pair In ActionSynonyms
                 If normalizedValue = pair.Key Then Return pair.Key
-                If SilaCanonicalTerms.ContainsAny(normalizedValue, pair.Value) Then Return pair.Key
+                If VelratoCanonicalTerms.ContainsAny(normalizedValue, pair.Value) Then Return pair.Key
             Next
         End If
 
         For Each pair In ActionSynonyms
-            If SilaCanonicalTerms.ContainsAny(userText, pair.Value) Then Return pair.Key
+            If VelratoCanonicalTerms.ContainsAny(userText, pair.Value) Then Return pair.Key
         Next
 
         Return "lookup"
     End Function
 
     Private Shared Function NormalizeDetailLevel(value As String, action As String) As String
-        Dim normalizedValue = SilaCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant()
+        Dim normalizedValue = VelratoCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant()
         Select Case normalizedValue
             Case "summary", "مختصر", "ملخص" : Return "summary"
             Case "detail", "details", "تفصيل", "تفصيلي" : Return "detail"
@@ -2730,7 +2730,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     End Function
 
     Private Shared Function NormalizeSortDirection(value As String) As String
-        Dim normalizedValue = SilaCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant()
+        Dim normalizedValue = VelratoCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant()
         If normalizedValue = "asc" OrElse normalizedValue = "ascending" OrElse normalizedValue = "تصاعدي" Then
             Return "asc"
         End If

@@ -19,13 +19,13 @@ Public NotInheritable Class SilaReceiptDetailPdfExporter
     Public Shared Function Export(receiptRows As DataTable, plan As SilaQueryPlan, Optional logContext As SilaAiLogContext = Nothing) As SilaPdfExportResult
         ' An empty input returns Nothing before any database or thread work.
         If receiptRows Is Nothing OrElse receiptRows.Rows.Count = 0 Then Return Nothing
-        Dim scope As SilaCapturedReportReadScope
+        Dim scope As VelratoCapturedReportReadScope
         Dim capturedFormats As VelratoNumberFormat.Snapshot
         Try
             ' The scope and number formats are captured here on the calling thread, before the
             ' worker thread starts. If the capture fails, nothing is exported and the result
             ' is Nothing.
-            scope = SilaCapturedReportReadScope.CaptureSource(SilaSqlExecutor.GetConnectionString())
+            scope = VelratoCapturedReportReadScope.CaptureSource(SilaSqlExecutor.GetConnectionString())
             capturedFormats = scope.Formats
         Catch
             Return Nothing
@@ -421,8 +421,8 @@ Public NotInheritable Class SilaReceiptDetailPdfExporter
     Private Shared Function SafeSystemCurrencyId() As Integer
         ' The scope value wins even when it is 0 or empty. The global value is read only when
         ' no scope is active.
-        If SilaCapturedReportReadScope.Current IsNot Nothing Then
-            Return SilaCapturedReportReadScope.Current.SystemCurrencyID
+        If VelratoCapturedReportReadScope.Current IsNot Nothing Then
+            Return VelratoCapturedReportReadScope.Current.SystemCurrencyID
         End If
         Try
             Return Convert.ToInt32(SysCurrID, CultureInfo.InvariantCulture)
@@ -432,8 +432,8 @@ Public NotInheritable Class SilaReceiptDetailPdfExporter
     End Function
 
     Private Shared Function SafeSystemCurrencyName() As String
-        If SilaCapturedReportReadScope.Current IsNot Nothing Then
-            Return SilaCapturedReportReadScope.Current.SystemCurrencyName
+        If VelratoCapturedReportReadScope.Current IsNot Nothing Then
+            Return VelratoCapturedReportReadScope.Current.SystemCurrencyName
         End If
         Try
             Return Convert.ToString(SysCurrName, CultureInfo.InvariantCulture).Trim()

@@ -68,7 +68,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
             Dim presetSession As SilaPendingPlanSession = SaveDraftSession(chatId, draft, missingKey, pickerOptions)
             Dim presetMarkup As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = Nothing
             If pickerOptions.Count > 0 Then
-                presetMarkup = SilaTelegramInlinePicker.BuildPicker(presetSession.SessionId, missingKey, pickerOptions, logContext)
+                presetMarkup = VelratoTelegramInlinePicker.BuildPicker(presetSession.SessionId, missingKey, pickerOptions, logContext)
             End If
             Return SilaProcessResult.CreateNeedUserPick(GetReceiptAccountPrompt(draft.ReceiptKind, side) & Environment.NewLine & refusal, presetMarkup, presetSession)
         End If
@@ -123,7 +123,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Dim accountMarkup As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = Nothing
 
         If suggestions.Count > 0 Then
-            accountMarkup = SilaTelegramInlinePicker.BuildPicker(suggestionSession.SessionId, selectedMissingField, suggestions, logContext)
+            accountMarkup = VelratoTelegramInlinePicker.BuildPicker(suggestionSession.SessionId, selectedMissingField, suggestions, logContext)
         End If
 
         Dim accountPrompt As String = BuildAccountSidePrompt(draft, side, resolution.Message, logContext)
@@ -243,7 +243,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
             Return Nothing
         End If
 
-        Dim result As SilaEntityResolutionResult = SilaCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = draft.CostCenterText}, logContext)
+        Dim result As SilaEntityResolutionResult = VelratoCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = draft.CostCenterText}, logContext)
         If result IsNot Nothing AndAlso result.ResolvedEntity IsNot Nothing Then
             ' A match without an Id is not accepted; it falls through to the suggestions.
             If result.ResolvedEntity.Id.HasValue Then
@@ -258,7 +258,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
             Dim costCenterSuggestions As List(Of VelratoSuggestionOption) = ConvertOptions(result.Suggestions, PendingCostCenter)
             draft.MissingField = PendingCostCenter
             Dim session As SilaPendingPlanSession = SaveDraftSession(chatId, draft, PendingCostCenter, costCenterSuggestions)
-            Dim markup As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = SilaTelegramInlinePicker.BuildPicker(session.SessionId, PendingCostCenter, costCenterSuggestions, logContext)
+            Dim markup As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = VelratoTelegramInlinePicker.BuildPicker(session.SessionId, PendingCostCenter, costCenterSuggestions, logContext)
             Return SilaProcessResult.CreateNeedUserPick("اختر مركز التكلفة.", markup, session)
         End If
 
@@ -323,7 +323,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         If resolution.Suggestions IsNot Nothing AndAlso resolution.Suggestions.Count > 0 Then
             draft.MissingField = PendingCurrency
             Dim session As SilaPendingPlanSession = SaveDraftSession(chatId, draft, PendingCurrency, resolution.Suggestions)
-            Dim markup As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = SilaTelegramInlinePicker.BuildPicker(session.SessionId, PendingCurrency, resolution.Suggestions, logContext)
+            Dim markup As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = VelratoTelegramInlinePicker.BuildPicker(session.SessionId, PendingCurrency, resolution.Suggestions, logContext)
             Return SilaProcessResult.CreateNeedUserPick("اختر العملة.", markup, session)
         End If
 

@@ -210,7 +210,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
   End Function
 
   Private Shared Function StripAccountKindWords(ByVal value As String) As String
-    Dim normalized = SilaAgentEntityScoring.Normalize(value)
+    Dim normalized = VelratoAgentEntityScoring.Normalize(value)
     ' If the name consists only of kind words, the unstripped form is kept so it can still be
     ' compared.
     Dim stripped = Regex.Replace(AccountKindWords.Replace(normalized, " "), "\s+", " ").Trim()
@@ -228,7 +228,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
     Dim bestScore As Decimal = 0D
     Dim secondScore As Decimal = 0D
     For Each row As DataRow In candidates.Rows
-      Dim score = SilaAgentEntityScoring.Score(statement, StripAccountKindWords(Convert.ToString(row("TreeName"), CultureInfo.InvariantCulture)))
+      Dim score = VelratoAgentEntityScoring.Score(statement, StripAccountKindWords(Convert.ToString(row("TreeName"), CultureInfo.InvariantCulture)))
       If score > bestScore Then
         secondScore = bestScore
         bestScore = score
@@ -251,13 +251,13 @@ Partial Public NotInheritable Class SilaReceiptEntryService
     Dim cleanTerm = If(term, "").Trim()
     If cleanTerm = "" Then Return Nothing
     Dim exactRows As New List(Of DataRow)()
-    Dim normalizedTerm = SilaAgentEntityScoring.Normalize(cleanTerm)
+    Dim normalizedTerm = VelratoAgentEntityScoring.Normalize(cleanTerm)
 
     For Each row As DataRow In candidates.Rows
       Dim treeName = Convert.ToString(row("TreeName"), CultureInfo.InvariantCulture).Trim()
       Dim treeNum = Convert.ToString(row("TreeNum"), CultureInfo.InvariantCulture).Trim()
       If String.Equals(treeName, cleanTerm, StringComparison.OrdinalIgnoreCase) OrElse
-         (normalizedTerm <> "" AndAlso String.Equals(SilaAgentEntityScoring.Normalize(treeName), normalizedTerm, StringComparison.Ordinal)) OrElse
+         (normalizedTerm <> "" AndAlso String.Equals(VelratoAgentEntityScoring.Normalize(treeName), normalizedTerm, StringComparison.Ordinal)) OrElse
          String.Equals(treeNum, cleanTerm, StringComparison.OrdinalIgnoreCase) Then exactRows.Add(row)
     Next
 
@@ -441,7 +441,7 @@ ORDER BY s.SheetName, s.SheetID",
     For Each row As DataRow In dt.Rows
       Dim sheetName = Convert.ToString(row("SheetName"), CultureInfo.InvariantCulture).Trim()
       Dim tableName = Convert.ToString(row("TblNoName"), CultureInfo.InvariantCulture).Trim()
-      Dim score = SilaCanonicalTerms.SimilarityScore(normalizedSource, NormalizeForMatch(sheetName))
+      Dim score = VelratoCanonicalTerms.SimilarityScore(normalizedSource, NormalizeForMatch(sheetName))
 
       ' The keyword boosts only raise the score, never lower it. They compare normalized text, so
       ' each keyword must be written as NormalizeForMatch outputs it.

@@ -162,12 +162,12 @@ Partial Public NotInheritable Class SilaReceiptEntryService
 #End Region
 
     Private Shared Function IsReceiptCreateRequest(text As String) As Boolean
-        Dim raw = SilaCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
+        Dim raw = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
         If raw <> "" AndAlso
-           Not SilaCanonicalTerms.ContainsAny(raw, "حركة", "تقرير", "كشف", "اطبع", "طباعة", "طباعه") Then
-            Dim hasPaymentWord = SilaCanonicalTerms.ContainsAny(raw, "قبض", "دفع", "صرف")
-            Dim hasReceiptWord = SilaCanonicalTerms.ContainsAny(raw, "ايصال", "إيصال", "اصال", "إصال", "سند")
-            Dim hasCreateVerb = SilaCanonicalTerms.ContainsAny(raw, "انشئ", "أنشئ", "إنشاء", "انشاء", "انشا", "أنشأ", "انشي", "اعمل", "سجل", "ادخل", "إدخال")
+           Not VelratoCanonicalTerms.ContainsAny(raw, "حركة", "تقرير", "كشف", "اطبع", "طباعة", "طباعه") Then
+            Dim hasPaymentWord = VelratoCanonicalTerms.ContainsAny(raw, "قبض", "دفع", "صرف")
+            Dim hasReceiptWord = VelratoCanonicalTerms.ContainsAny(raw, "ايصال", "إيصال", "اصال", "إصال", "سند")
+            Dim hasCreateVerb = VelratoCanonicalTerms.ContainsAny(raw, "انشئ", "أنشئ", "إنشاء", "انشاء", "انشا", "أنشأ", "انشي", "اعمل", "سجل", "ادخل", "إدخال")
             If hasPaymentWord AndAlso (hasReceiptWord OrElse hasCreateVerb) Then Return True
         End If
 
@@ -182,10 +182,10 @@ Partial Public NotInheritable Class SilaReceiptEntryService
     End Function
 
     Private Shared Function IsReceiptReadOrPrintRequest(text As String) As Boolean
-        Dim raw = SilaCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
+        Dim raw = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
         If raw = "" Then Return False
 
-        Dim printOrView = SilaCanonicalTerms.ContainsAny(raw,
+        Dim printOrView = VelratoCanonicalTerms.ContainsAny(raw,
                                                           U("0627 0646 0634 0626"),
                                                           U("0623 0646 0634 0626"),
                                                           U("0625 0646 0634 0627 0621"),
@@ -196,7 +196,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
                                                           U("0627 0639 0645 0644"),
                                                           U("0627 0639 0645") & " " & U("0644"),
                                                           U("0639 0645 0644"))
-        Dim readOrPreview = SilaCanonicalTerms.ContainsAny(raw,
+        Dim readOrPreview = VelratoCanonicalTerms.ContainsAny(raw,
                                                            U("0627 0634 0648 0641"),
                                                            U("0627 0642 0648 0627 0631"),
                                                            U("0627 0642 0648 0649 0645"),
@@ -207,7 +207,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
                                                            U("0627 0631 0633 0644"),
                                                            U("0623 0631 0633 0644"),
                                                            U("0627 0648 0631") & " " & U("0644"))
-        Dim bareReadVerb = SilaCanonicalTerms.ContainsAny(raw,
+        Dim bareReadVerb = VelratoCanonicalTerms.ContainsAny(raw,
                                                           U("0627 0642 0631"),
                                                           U("0627 0642 0631"),
                                                           U("0627 0642 0631"),

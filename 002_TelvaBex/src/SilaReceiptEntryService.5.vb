@@ -16,7 +16,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Dim parsedNumber As Decimal = 0D
         ' A leading number wins over the word table. A zero or negative number falls through to
         ' the word check instead.
-        If SilaCanonicalTerms.TryExtractLeadingNumber(normalized, parsedNumber) AndAlso parsedNumber > 0D Then
+        If VelratoCanonicalTerms.TryExtractLeadingNumber(normalized, parsedNumber) AndAlso parsedNumber > 0D Then
             amount = parsedNumber
             Return True
         End If
@@ -317,12 +317,12 @@ Partial Public NotInheritable Class SilaReceiptEntryService
     End Function
 
     Private Shared Function NormalizeDigits(ByVal value As String) As String
-        Return SilaCanonicalTerms.NormalizeDigitsToWestern(If(value, ""))
+        Return VelratoCanonicalTerms.NormalizeDigitsToWestern(If(value, ""))
     End Function
 
     Private Shared Function NormalizeForMatch(ByVal value As String) As String
         ' The result is trimmed and lowercased, so callers compare against lowercase normalized
         ' words.
-        Return SilaCanonicalTerms.NormalizeDigitsToWestern(SilaCanonicalTerms.NormalizeArabic(If(value, ""))).Trim().ToLowerInvariant()
+        Return VelratoCanonicalTerms.NormalizeDigitsToWestern(VelratoCanonicalTerms.NormalizeArabic(If(value, ""))).Trim().ToLowerInvariant()
     End Function
 End Class

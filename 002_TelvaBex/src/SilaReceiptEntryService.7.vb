@@ -154,7 +154,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
             Next
             ' The settlement refresh runs whenever the list has entries, even if every pair was
             ' skipped.
-            If links.Count > 0 Then SilaInvoiceSettlementStatus.RefreshForReceipt(c, tx, esalId, sheetId, False)
+            If links.Count > 0 Then VelratoInvoiceSettlementStatus.RefreshForReceipt(c, tx, esalId, sheetId, False)
         End If
     End Sub
 

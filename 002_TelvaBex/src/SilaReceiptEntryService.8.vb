@@ -19,7 +19,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
             VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblQaid SET Del=1 WHERE QaidID=@q; UPDATE dbo.TblQaidNo SET Del=1 WHERE QaidID=@q;", "@q", qaid)
             SilaInventoryAtomicOperations.RefreshJournal(qaid, c, tx)
         End If
-        SilaInvoiceSettlementStatus.RefreshForReceipt(c, tx, esalId, sheetId, True)
+        VelratoInvoiceSettlementStatus.RefreshForReceipt(c, tx, esalId, sheetId, True)
     End Sub
 
     Friend Shared Function SaveWebCurrencyEsal(c As SqlConnection, tx As SqlTransaction, d As SilaCurrencyEsalDraft, userId As Integer, shift As Long, Optional documentDate As Date? = Nothing, Optional pending As Boolean = False, Optional charges As SilaCurrencyEsalCharges = Nothing) As VelratoReceiptEntrySaveResult

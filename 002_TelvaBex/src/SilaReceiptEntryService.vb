@@ -202,7 +202,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
                 ApplyAccount(draft, "debit", account, logContext)
 
             Case PendingCostCenter
-                Dim center = SilaCostCenterResolver.LookupById(entityId, logContext)
+                Dim center = VelratoCostCenterResolver.LookupById(entityId, logContext)
                 If center Is Nothing OrElse Not center.Id.HasValue Then Return SilaProcessResult.CreateFailure("مركز التكلفة المختار غير صالح.", "")
                 draft.CostCenterId = center.Id.Value
                 draft.CostCenterName = If(center.Name, "")
@@ -405,7 +405,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Dim options As List(Of VelratoSuggestionOption) = Nothing
 
         If draft.ReceiptKind <> "" Then
-            Dim kindRes = SilaSheetResolver.ResolveReceiptBookType(draft.ReceiptKind, draft.OriginalText, logContext)
+            Dim kindRes = VelratoSheetResolver.ResolveReceiptBookType(draft.ReceiptKind, draft.OriginalText, logContext)
             If kindRes IsNot Nothing AndAlso kindRes.ResolvedEntity IsNot Nothing AndAlso kindRes.ResolvedEntity.Id.HasValue Then
                 Dim info = LoadReceiptSheetById(kindRes.ResolvedEntity.Id.Value, logContext)
                 If info IsNot Nothing Then
@@ -445,7 +445,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
 
         draft.MissingField = PendingSheet
         Dim session = SaveDraftSession(chatId, draft, PendingSheet, options)
-        Dim keyboard = SilaTelegramInlinePicker.BuildPicker(session.SessionId, PendingSheet, options, logContext)
+        Dim keyboard = VelratoTelegramInlinePicker.BuildPicker(session.SessionId, PendingSheet, options, logContext)
         Return SilaProcessResult.CreateNeedUserPick("اختر نوع الإيصال/الدفتر.", keyboard, session)
     End Function
 

@@ -96,7 +96,7 @@ Public NotInheritable Class SilaReceiptLifecycle
         ' A saved receipt is editable only while waiting (DocumentWait 1) and unlocked; what
         ' passes still needs the matching edit permission.
         Return If(receipt > 0 AndAlso (waiting <> 1 OrElse locked), False,
-            SilaPermissionEvaluator.CanExecuteReceipt(kind, SilaDocumentStateAction.EditActionFor(receipt <= 0, waiting), False))
+            SilaPermissionEvaluator.CanExecuteReceipt(kind, VelratoDocumentStateAction.EditActionFor(receipt <= 0, waiting), False))
     End Function
 
     Public Shared Sub Attach(owner As Form, header As Control, id As Func(Of Long), sheet As Func(Of Long), kind As Func(Of Long), waiting As Func(Of Long), reload As Action, Optional lockClick As Action = Nothing, Optional isLocked As Func(Of Boolean) = Nothing, Optional saveClick As Func(Of Boolean) = Nothing)
@@ -182,9 +182,9 @@ Public NotInheritable Class SilaReceiptLifecycle
                 ' Captured before the await so navigating or reloading during the background work
                 ' cannot change which database, receipt or state is committed.
                 Dim source = OBJ.SQLconn.ConnectionString, captureId = id(), captureSheet = sheet(), captureKind = kind(), captureExpected = waiting()
-                Dim actor As Long = CLng(OBJ.ToDec(User)), baseCurrency As Long = CLng(SysCurrID), actionName = If(captureExpected = 1, "Approve", "Cancel"), identity = SilaWorkspaceAuthorizationService.CurrentPermissionIdentity(), expectedSow As Boolean = False
+                Dim actor As Long = CLng(OBJ.ToDec(User)), baseCurrency As Long = CLng(SysCurrID), actionName = If(captureExpected = 1, "Approve", "Cancel"), identity = VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity(), expectedSow As Boolean = False
                 If captureExpected = 0 AndAlso isLocked IsNot Nothing AndAlso isLocked() Then
-                    Dim unlockPermission = SilaDocumentStateAction.ReceiptLockKey(captureKind, "Unlock")
+                    Dim unlockPermission = VelratoDocumentStateAction.ReceiptLockKey(captureKind, "Unlock")
                     If UserDr Is Nothing OrElse Not SilaPermissionEvaluator.CanLockDocument(unlockPermission) Then
                         ' These returns sit outside the Try, so they must clear active themselves;
                         ' the Finally does it for every later exit.
@@ -243,7 +243,7 @@ Public NotInheritable Class SilaReceiptLifecycle
                 ' going to a worker thread. Authorization fails if any of them changed since, so a
                 ' user or database switch mid-operation cannot commit under the old session. It
                 ' runs once before and once after the mutations.
-                Return source = OBJ.SQLconn.ConnectionString AndAlso actor = CLng(OBJ.ToDec(User)) AndAlso identity = SilaWorkspaceAuthorizationService.CurrentPermissionIdentity() AndAlso permission <> "" AndAlso SilaPermissionEvaluator.Evaluate(permission, context, False).ExecuteAllowed
+                Return source = OBJ.SQLconn.ConnectionString AndAlso actor = CLng(OBJ.ToDec(User)) AndAlso identity = VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity() AndAlso permission <> "" AndAlso SilaPermissionEvaluator.Evaluate(permission, context, False).ExecuteAllowed
             End Function
         Using connection As New SqlClient.SqlConnection(source)
             connection.Open()
@@ -362,7 +362,7 @@ Public NotInheritable Class SilaReceiptLifecycle
         ' Customer/supplier reports read DocumentWait/payment rows directly,
         ' so suspended cash must immediately stop paying invoices; approval
         ' re-pays them from persisted receipt details.
-        SilaInvoiceSettlementStatus.RefreshForReceipt(connection, transaction, receipt, sheet, expected = 0)
+        VelratoInvoiceSettlementStatus.RefreshForReceipt(connection, transaction, receipt, sheet, expected = 0)
         ' Journal and currency refreshes come after the state UPDATE so they read the new
         ' DocumentWait.
         SilaInventoryAtomicOperations.RefreshJournal(qaidId, connection, transaction)

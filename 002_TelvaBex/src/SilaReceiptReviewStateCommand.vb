@@ -81,14 +81,14 @@ Public NotInheritable Class SilaReceiptReviewStateCommand
         failureReason = String.Empty
         ' Every failure returns Nothing with a reason and changes no data.
         Try
-            Dim actor As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+            Dim actor As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
             If receiptID <= 0 OrElse sheetID <= 0 OrElse journalID <= 0 OrElse actor < 0 OrElse
                OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing OrElse Not LockAllowed() Then
                 failureReason = "لا تتوفر صلاحية مراجعة هذا الإيصال أو هويته المحفوظة."
                 Return Nothing
             End If
             Dim source As String = OBJ.SQLconn.ConnectionString
-            Dim identity As String = SilaWorkspaceAuthorizationService.CurrentPermissionIdentity()
+            Dim identity As String = VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity()
             Using connection As New SqlConnection(source)
                 connection.Open()
                 ' There is no transaction here, so this read takes no lock hints. The commit reads
@@ -219,10 +219,10 @@ Public NotInheritable Class SilaReceiptReviewStateCommand
         ' Ordinal comparison means any difference in the connection string or permission identity
         ' invalidates the snapshot.
         Return value IsNot Nothing AndAlso OBJ IsNot Nothing AndAlso OBJ.SQLconn IsNot Nothing AndAlso
-               value.CapturedActor = SilaWorkspaceAuthorizationService.CurrentUserNumber() AndAlso
+               value.CapturedActor = VelratoWorkspaceAuthorizationService.CurrentUserNumber() AndAlso
                String.Equals(value.CapturedSource, OBJ.SQLconn.ConnectionString, StringComparison.Ordinal) AndAlso
                String.Equals(value.CapturedPermissionIdentity,
-                             SilaWorkspaceAuthorizationService.CurrentPermissionIdentity(), StringComparison.Ordinal)
+                             VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity(), StringComparison.Ordinal)
     End Function
 
     Friend Shared Function IsCurrentSnapshot(ByVal value As Snapshot) As Boolean

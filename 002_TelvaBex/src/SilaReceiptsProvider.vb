@@ -66,7 +66,7 @@ Friend NotInheritable Class SilaReceiptsProvider
         metadata.Dimensions.Add(New SilaReportFieldMetadata() With {.Key = "note", .Caption = "البيان", .Type = "text"})
         ' This probe must stay identical to the one in Load. Both columns are required because
         ' the name comes from dbo.TblBranch through a.BranchID.
-        If SilaReportStudioColumnProbe.Exists(ctx, "dbo.TblEsal", "BranchID") AndAlso SilaReportStudioColumnProbe.Exists(ctx, "dbo.TblBranch", "BranchName") Then
+        If VelratoReportStudioColumnProbe.Exists(ctx, "dbo.TblEsal", "BranchID") AndAlso VelratoReportStudioColumnProbe.Exists(ctx, "dbo.TblBranch", "BranchName") Then
             metadata.Dimensions.Add(New SilaReportFieldMetadata() With {.Key = "branch_name", .Caption = "الفرع", .Type = "text"})
         End If
         ' Without amount rights the measures are left out entirely rather than blanked, and
@@ -128,7 +128,7 @@ Friend NotInheritable Class SilaReceiptsProvider
         query.Append("(SELECT t.TreeName FROM dbo.TblTree t WHERE t.TreeID=CASE WHEN s.DocumentType=8 THEN a.TreeID_ma ELSE a.TreeID_da END) AS cash_account_name, ")
         query.Append("ISNULL(a.EsalNote,N'') AS note")
         ' Same probe as in Describe, so branch_name appears in both or in neither.
-        If SilaReportStudioColumnProbe.Exists(ctx, "dbo.TblEsal", "BranchID") AndAlso SilaReportStudioColumnProbe.Exists(ctx, "dbo.TblBranch", "BranchName") Then
+        If VelratoReportStudioColumnProbe.Exists(ctx, "dbo.TblEsal", "BranchID") AndAlso VelratoReportStudioColumnProbe.Exists(ctx, "dbo.TblBranch", "BranchName") Then
             query.Append(", (SELECT br.BranchName FROM dbo.TblBranch br WHERE br.BranchID=a.BranchID) AS branch_name")
         End If
         ' Missing amounts come back as 0, not NULL, so sum/min/max never see nulls.
@@ -162,7 +162,7 @@ Friend NotInheritable Class SilaReceiptsProvider
         query.Append(SilaInventoryReportQueryPolicy.DateRange("a.DocumentDate", If(dtFrom.HasValue, DirectCast(dtFrom.Value, Object), Nothing), If(dtTo.HasValue, DirectCast(dtTo.Value, Object), Nothing), params, "@EsalDate"))
         ' Sorting by date, then type, then EsalID keeps the row order the same between runs.
         query.Append(" ORDER BY a.DocumentDate,s.DocumentType,a.EsalID")
-        Return SilaReportScopedReader.Read(ctx, query.ToString(), params, token)
+        Return VelratoReportScopedReader.Read(ctx, query.ToString(), params, token)
     End Function
 
 End Class

@@ -33,19 +33,19 @@ Public NotInheritable Class SilaReceiptsWorkspaceDashboardProvider
 
     Public ReadOnly Property CanViewAmounts As Boolean Implements ISilaWorkspaceDashboardProvider.CanViewAmounts
         Get
-            Return SilaReceiptsWorkspaceDataService.CanCurrentUserViewAmounts()
+            Return VelratoReceiptsWorkspaceDataService.CanCurrentUserViewAmounts()
         End Get
     End Property
 
     Public Function LoadSheetsAsync(cancellationToken As CancellationToken) As Task(Of DataTable) Implements ISilaWorkspaceDashboardProvider.LoadSheetsAsync
-        Return SilaReceiptsWorkspaceDataService.LoadAllowedSheetsAsync(_documentTypes, cancellationToken)
+        Return VelratoReceiptsWorkspaceDataService.LoadAllowedSheetsAsync(_documentTypes, cancellationToken)
     End Function
 
     Public Function LoadAnalyticsAsync(context As SilaWorkspaceDashboardContext, cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot) Implements ISilaWorkspaceDashboardProvider.LoadAnalyticsAsync
-        Return SilaReceiptsWorkspaceDataService.LoadAnalyticsAsync(context, cancellationToken)
+        Return VelratoReceiptsWorkspaceDataService.LoadAnalyticsAsync(context, cancellationToken)
     End Function
 
     Public Function LoadMovementPageAsync(context As SilaWorkspaceDashboardContext, cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage) Implements ISilaWorkspaceDashboardProvider.LoadMovementPageAsync
-        Return SilaReceiptsWorkspaceDataService.LoadMovementPageAsync(context, cancellationToken)
+        Return VelratoReceiptsWorkspaceDataService.LoadMovementPageAsync(context, cancellationToken)
     End Function
 End Class

@@ -35,9 +35,9 @@ Public NotInheritable Class SilaReconciliationAdvisorService
     ''' </summary>
     Private Shared Function LooksLikeCashReconciliationAdvice(normalized As String) As Boolean
         Dim low As String = If(normalized, "")
-        If Not SilaCanonicalTerms.ContainsAny(low, New String() {"خزينة", "الخزينة", "الصندوق", "الخزائن"}) Then Return False
-        If SilaCanonicalTerms.ContainsAny(low, New String() {"انشئ", "أنشئ", "إنشاء", "احفظ", "نفذ", "نفّذ", "رحل", "رحّل"}) Then Return False
-        Return SilaCanonicalTerms.ContainsAny(low, New String() {"رصيدها الفعلي", "الرصيد الفعلي", "حلل الفرق", "اقترح تسوية", "اقتراح تسوية", "عجز وفائض", "تسوية خزينة"})
+        If Not VelratoCanonicalTerms.ContainsAny(low, New String() {"خزينة", "الخزينة", "الصندوق", "الخزائن"}) Then Return False
+        If VelratoCanonicalTerms.ContainsAny(low, New String() {"انشئ", "أنشئ", "إنشاء", "احفظ", "نفذ", "نفّذ", "رحل", "رحّل"}) Then Return False
+        Return VelratoCanonicalTerms.ContainsAny(low, New String() {"رصيدها الفعلي", "الرصيد الفعلي", "حلل الفرق", "اقترح تسوية", "اقتراح تسوية", "عجز وفائض", "تسوية خزينة"})
     End Function
 
     ''' <summary>
@@ -45,8 +45,8 @@ Public NotInheritable Class SilaReconciliationAdvisorService
     ''' </summary>
     Private Shared Function LooksLikeInventoryReconciliationAdvice(normalized As String) As Boolean
         Dim low As String = If(normalized, "")
-        If Not SilaCanonicalTerms.ContainsAny(low, New String() {"تسوية جردية", "تسويه جرديه", "اقترح تسوية جرد", "اقتراح تسوية جرد", "تحليل جرد"}) Then Return False
-        If SilaCanonicalTerms.ContainsAny(low, New String() {"انشئ", "أنشئ", "إنشاء", "احفظ", "نفذ", "نفّذ"}) Then Return False
+        If Not VelratoCanonicalTerms.ContainsAny(low, New String() {"تسوية جردية", "تسويه جرديه", "اقترح تسوية جرد", "اقتراح تسوية جرد", "تحليل جرد"}) Then Return False
+        If VelratoCanonicalTerms.ContainsAny(low, New String() {"انشئ", "أنشئ", "إنشاء", "احفظ", "نفذ", "نفّذ"}) Then Return False
         Return True
     End Function
 
@@ -224,7 +224,7 @@ WHERE i.ItemID = @item_id
     ''' </summary>
     Private Shared Function TryExtractAmount(userText As String, ByRef value As Decimal) As Boolean
         value = 0D
-        Dim matches As MatchCollection = Regex.Matches(SilaCanonicalTerms.NormalizeDigitsToWestern(If(userText, "")), "[-+]?\d+(?:[\.,]\d+)?")
+        Dim matches As MatchCollection = Regex.Matches(VelratoCanonicalTerms.NormalizeDigitsToWestern(If(userText, "")), "[-+]?\d+(?:[\.,]\d+)?")
         If matches Is Nothing OrElse matches.Count = 0 Then Return False
         Return Decimal.TryParse(matches(matches.Count - 1).Value.Replace(",", "."), NumberStyles.Any, CultureInfo.InvariantCulture, value)
     End Function
@@ -246,7 +246,7 @@ WHERE i.ItemID = @item_id
     End Function
 
     Private Shared Function ExtractInventoryItemText(userText As String) As String
-        Dim text As String = SilaCanonicalTerms.NormalizeDigitsToWestern(If(userText, ""))
+        Dim text As String = VelratoCanonicalTerms.NormalizeDigitsToWestern(If(userText, ""))
         ' A number after صنف or الصنف, with optional رقم, wins and is returned alone; "لصنف رقم
         ' 520" gives 520 because صنف sits inside لصنف.
         Dim m As Match = Regex.Match(text, "(?:صنف|الصنف)\s+(?:رقم\s+)?(\d+)", RegexOptions.IgnoreCase)

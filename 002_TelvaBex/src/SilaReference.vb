@@ -97,7 +97,7 @@ Friend NotInheritable Class RefColumn
 
     Public Function ColumnSql(targetCollation As String) As String
         Dim sb As New StringBuilder()
-        sb.Append(SilaReferenceSql.Q(Name)).Append(" ").Append(TypeSql)
+        sb.Append(VelratoReferenceSql.Q(Name)).Append(" ").Append(TypeSql)
         ' COLLATE is written only when it differs from the target collation, ignoring case.
         ' Otherwise the column takes the target database default.
         If IsStringType AndAlso Collation.Length > 0 AndAlso
@@ -119,7 +119,7 @@ Friend NotInheritable Class RefColumn
     ' Stage column: same as ColumnSql but without IDENTITY.
     Public Function StageColumnSql(targetCollation As String) As String
         Dim sb As New StringBuilder()
-        sb.Append(SilaReferenceSql.Q(Name)).Append(" ").Append(TypeSql)
+        sb.Append(VelratoReferenceSql.Q(Name)).Append(" ").Append(TypeSql)
         If IsStringType AndAlso Collation.Length > 0 AndAlso
            Not String.Equals(Collation, targetCollation, StringComparison.OrdinalIgnoreCase) Then
             sb.Append(" COLLATE ").Append(Collation)

@@ -77,7 +77,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
 
                 ' Status still Unset means nothing stopped the run, and the message is cleared.
                 If Res.Status = VelratoReferenceStatus.Unset Then Res.Message = String.Empty
-            Catch stx As SilaReferenceStopException
+            Catch stx As VelratoReferenceStopException
                 Res.Status = stx.Status : Res.Message = stx.Message
             Catch oce As OperationCanceledException
                 Res.Status = VelratoReferenceStatus.Cancelled
@@ -86,13 +86,13 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
                 ' connection is reported as Cancelled.
                 If _opt.Token.IsCancellationRequested Then
                     Res.Status = VelratoReferenceStatus.Cancelled
-                ElseIf SilaReferenceSql.IsConnectionLost(ex, _src) OrElse
-                       SilaReferenceSql.IsConnectionLost(ex, _tgt) Then
+                ElseIf VelratoReferenceSql.IsConnectionLost(ex, _src) OrElse
+                       VelratoReferenceSql.IsConnectionLost(ex, _tgt) Then
                     Res.Status = VelratoReferenceStatus.ConnectionLost
-                    Res.Message = SilaReferenceSql.FirstLine(ex.Message)
+                    Res.Message = VelratoReferenceSql.FirstLine(ex.Message)
                 Else
                     Res.Status = VelratoReferenceStatus.Failed
-                    Res.Message = SilaReferenceSql.FirstLine(ex.Message)
+                    Res.Message = VelratoReferenceSql.FirstLine(ex.Message)
                 End If
             Finally
                 Finish()
@@ -141,7 +141,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
                 Dim message As String = Res.Status.ToString() & If(Res.Message.Length > 0, ": " & Res.Message, String.Empty)
                 ' This uses a separate short session with a 30 second timeout rather than _tgt,
                 ' and passes no cancellation token.
-                Using db As VelratoReferenceDb = SilaReferenceCatalog.OpenEngineSession(_tgtCs, _opt.ApplicationName, Nothing, 30)
+                Using db As VelratoReferenceDb = VelratoReferenceCatalog.OpenEngineSession(_tgtCs, _opt.ApplicationName, Nothing, 30)
                     db.NonQuery("UPDATE sila_ref.Catalog SET LastError = @e, LastRefreshStartedUtc = @s, TablesFailed = @f WHERE Id = 1", 0,
                                  New SqlClient.SqlParameter("@e", SqlDbType.NVarChar, -1) With {.Value = message},
                                  New SqlClient.SqlParameter("@s", SqlDbType.DateTime2) With {.Value = _started},
@@ -172,47 +172,47 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
                                              CultureInfo.InvariantCulture),
                             "SILA-REFERENCE-COPY-V1", StringComparison.Ordinal)
                         If Not referenced Then
-                            Throw New SilaReferenceStopException(VelratoReferenceStatus.NotAReference,
+                            Throw New VelratoReferenceStopException(VelratoReferenceStatus.NotAReference,
                                 "The target has bookkeeping without the reference marker.")
                         End If
                     Else
                         Dim any As Integer = Convert.ToInt32(
                             t.Scalar("SELECT COUNT(*) FROM sys.objects WHERE is_ms_shipped = 0"),
                             CultureInfo.InvariantCulture)
-                        If any > 0 Then Throw New SilaReferenceStopException(VelratoReferenceStatus.NotAReference,
+                        If any > 0 Then Throw New VelratoReferenceStopException(VelratoReferenceStatus.NotAReference,
                            "The target database is not empty and is not a reference copy: refused.")
                     End If
                 End Using
-            Catch stx As SilaReferenceStopException
+            Catch stx As VelratoReferenceStopException
                 ' Stop and cancel exceptions are rethrown unchanged so that they are not turned
                 ' into TargetUnreachable below.
                 Throw
             Catch ocex As OperationCanceledException
                 Throw
             Catch ex As Exception
-                Throw New SilaReferenceStopException(VelratoReferenceStatus.TargetUnreachable,
-                                                     SilaReferenceSql.FirstLine(ex.Message))
+                Throw New VelratoReferenceStopException(VelratoReferenceStatus.TargetUnreachable,
+                                                     VelratoReferenceSql.FirstLine(ex.Message))
             End Try
 
             If Not referenced Then
                 ' Only an empty target reaches this point. It is initialized after the checking
                 ' session has been closed.
-                Dim r As SilaReferenceOperationResult = SilaReferenceCatalog.Initialize(_tgtCs, dbName)
+                Dim r As VelratoReferenceOperationResult = VelratoReferenceCatalog.Initialize(_tgtCs, dbName)
                 If Not r.Success Then
-                    Throw New SilaReferenceStopException(r.Status, r.Message)
+                    Throw New VelratoReferenceStopException(r.Status, r.Message)
                 End If
             End If
         End Sub
 
         Private Sub OpenTarget()
             Try
-                _tgt = SilaReferenceCatalog.OpenEngineSession(_tgtCs, _opt.ApplicationName, _opt.Token,
+                _tgt = VelratoReferenceCatalog.OpenEngineSession(_tgtCs, _opt.ApplicationName, _opt.Token,
                                _opt.CommandTimeoutSeconds)
             Catch ocex As OperationCanceledException
                 Throw
             Catch ex As Exception
-                Throw New SilaReferenceStopException(VelratoReferenceStatus.TargetUnreachable,
-                                                     SilaReferenceSql.FirstLine(ex.Message))
+                Throw New VelratoReferenceStopException(VelratoReferenceStatus.TargetUnreachable,
+                                                     VelratoReferenceSql.FirstLine(ex.Message))
             End Try
             ' With @LockOwner = N'Session', the app lock is held for as long as this session stays
             ' open. The target session must therefore stay open for the whole run; disposing it in
@@ -226,7 +226,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
             ' sp_getapplock returns 0 or 1 when the lock is granted and a negative value when it
             ' is not.
             If gate < 0 Then
-                Throw New SilaReferenceStopException(VelratoReferenceStatus.AlreadyRunning,
+                Throw New VelratoReferenceStopException(VelratoReferenceStatus.AlreadyRunning,
                    "Another refresh of this reference copy is running.")
             End If
             ' the target's collation, used for the stage tables
@@ -243,8 +243,8 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
             Catch ocex As OperationCanceledException
                 Throw
             Catch ex As Exception
-                Throw New SilaReferenceStopException(VelratoReferenceStatus.SourceUnreachable,
-                                                     SilaReferenceSql.FirstLine(ex.Message))
+                Throw New VelratoReferenceStopException(VelratoReferenceStatus.SourceUnreachable,
+                                                     VelratoReferenceSql.FirstLine(ex.Message))
             End Try
         End Sub
 
@@ -364,7 +364,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
                 q.Append("(SELECT is_read_committed_snapshot_on FROM sys.databases WHERE database_id = DB_ID()) AS rcsi, ")
                 q.Append("CAST(SERVERPROPERTY('ProductVersion') AS nvarchar(50)) AS ver, ")
                 q.Append("CAST(DATABASEPROPERTYEX(DB_NAME(), 'Collation') AS nvarchar(128)) AS coll, @@SERVERNAME AS srv, DB_NAME() AS db; ")
-                q.Append(SilaReferenceSchemaCloner.QuickSignatureSql).Append("; ")
+                q.Append(VelratoReferenceSchemaCloner.QuickSignatureSql).Append("; ")
             ElseIf withT0 Then
                 q.Append("SELECT SYSUTCDATETIME() AS t0; ")
             End If
@@ -414,7 +414,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
             Res.Guard = g
             ' A status still Unset means the guard refused nothing.
             If g.Status <> VelratoReferenceStatus.Unset Then
-                Throw New SilaReferenceStopException(g.Status, "Write guard: " & g.Message)
+                Throw New VelratoReferenceStopException(g.Status, "Write guard: " & g.Message)
             End If
         End Sub
 
@@ -436,7 +436,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
             ' columns; the full list is in Res.UnclassifiedSecretColumns.
             If secretProblems.Count > 0 Then
                 Res.UnclassifiedSecretColumns.AddRange(secretProblems)
-                Throw New SilaReferenceStopException(VelratoReferenceStatus.UnclassifiedSecretColumn,
+                Throw New VelratoReferenceStopException(VelratoReferenceStatus.UnclassifiedSecretColumn,
                     "Unclassified secret-looking column(s), nothing copied: " _
                     & String.Join(", ", secretProblems.Take(10)))
             End If
@@ -446,7 +446,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
             ' tables no longer in the source are marked not refreshed; the copy
             ' keeps their data
             Dim map As New List(Of String)()
-            For Each p In plans : map.Add(SilaReferenceSql.Lit(p.Key)) : Next
+            For Each p In plans : map.Add(VelratoReferenceSql.Lit(p.Key)) : Next
             ' An empty list would produce NOT IN (), which is not valid SQL, so the update is
             ' skipped when there are no plans. Each key is matched against SchemaName + '.' +
             ' TableName, so Key has to have exactly that form.
@@ -491,7 +491,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
             Dim never As String = _policy.NeverCopyReason(t.Schema, t.Name)
             If never IsNot Nothing Then
                 p.Included = False : p.SkipReason = "never copied: " & never
-                p.PlanHash = SilaReferenceSql.Sha256Hex("skip|" & p.SkipReason)
+                p.PlanHash = VelratoReferenceSql.Sha256Hex("skip|" & p.SkipReason)
                 Return p
             End If
 
@@ -534,18 +534,18 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
             Next
             If copyCols.Count = 0 Then
                 p.Included = False : p.SkipReason = "no copyable column"
-                p.PlanHash = SilaReferenceSql.Sha256Hex("skip|" & p.SkipReason)
+                p.PlanHash = VelratoReferenceSql.Sha256Hex("skip|" & p.SkipReason)
                 Return p
             End If
 
             p.Included = True
-            p.CopyColumns = String.Join(",", copyCols.Select(Function(c) SilaReferenceSql.Q(c.Name)))
+            p.CopyColumns = String.Join(",", copyCols.Select(Function(c) VelratoReferenceSql.Q(c.Name)))
 
             ' fingerprint columns: non-checksum types drop out, and the rest are
             ' grouped by 100
             Dim fpCols As List(Of String) = copyCols.Where(
                 Function(c) Not NonChecksumTypes.Contains(c.BaseType)) _
-                .Select(Function(c) SilaReferenceSql.Q(c.Name)).ToList()
+                .Select(Function(c) VelratoReferenceSql.Q(c.Name)).ToList()
             ' Example: 250 fingerprint columns give groups of 100, 100 and 50. With no such
             ' columns, FpGroups stays empty.
             For i As Integer = 0 To fpCols.Count - 1 Step 100
@@ -558,17 +558,17 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
             If idx Is Nothing Then idx = t.Indexes.FirstOrDefault(Function(i) i.IsPrimaryKey)
             If idx IsNot Nothing AndAlso idx.Keys.Count > 0 Then
                 p.OrderBy = String.Join(",",
-                   idx.Keys.Select(Function(k) SilaReferenceSql.Q(k.Name) & If(k.Descending, " DESC", " ASC")))
+                   idx.Keys.Select(Function(k) VelratoReferenceSql.Q(k.Name) & If(k.Descending, " DESC", " ASC")))
                 Dim kc As RefColumn = t.FindColumn(idx.Keys(0).Name)
                 ' MaxExpr is built from the first key column only. It is left empty for the types
                 ' listed, and a computed first key column leaves it unset.
                 If kc IsNot Nothing AndAlso Not kc.IsComputed Then
                     Select Case kc.BaseType
-                        Case "bit" : p.MaxExpr = "CONVERT(tinyint," & SilaReferenceSql.Q(kc.Name) & ")"
-                        Case "uniqueidentifier" : p.MaxExpr = "CONVERT(char(36)," & SilaReferenceSql.Q(kc.Name) & ")"
+                        Case "bit" : p.MaxExpr = "CONVERT(tinyint," & VelratoReferenceSql.Q(kc.Name) & ")"
+                        Case "uniqueidentifier" : p.MaxExpr = "CONVERT(char(36)," & VelratoReferenceSql.Q(kc.Name) & ")"
                         Case "text", "ntext", "image", "xml", "geography", "geometry", "hierarchyid", "sql_variant"
                             p.MaxExpr = String.Empty
-                        Case Else : p.MaxExpr = SilaReferenceSql.Q(kc.Name)
+                        Case Else : p.MaxExpr = VelratoReferenceSql.Q(kc.Name)
                     End Select
                 End If
             End If
@@ -584,16 +584,16 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
             ' the excluded ones. Each excluded column is filled with a typed empty value, so the
             ' two lists must keep the same order.
             p.InsertColumns = String.Join(",",
-               copyCols.Select(Function(c) SilaReferenceSql.Q(c.Name)).Concat(
-               excluded.Select(Function(e) SilaReferenceSql.Q(e.Key.Name))))
+               copyCols.Select(Function(c) VelratoReferenceSql.Q(c.Name)).Concat(
+               excluded.Select(Function(e) VelratoReferenceSql.Q(e.Key.Name))))
             p.InsertSelect = String.Join(",",
-               copyCols.Select(Function(c) SilaReferenceSql.Q(c.Name)).Concat(
+               copyCols.Select(Function(c) VelratoReferenceSql.Q(c.Name)).Concat(
                excluded.Select(Function(e) e.Key.TypedEmptyCast())))
             p.ExcludedInfo = String.Join(Chr(10), excluded.Select(Function(e) e.Key.Name & " | " & e.Value))
 
             ' The hash covers every generated SQL fragment and the exclusion list. Any change to
             ' any of them counts as a new plan, and Store then clears the table's fingerprints.
-            p.PlanHash = SilaReferenceSql.Sha256Hex(String.Join("|",
+            p.PlanHash = VelratoReferenceSql.Sha256Hex(String.Join("|",
                 p.StageDdl, p.CopyColumns, JsonConvert.SerializeObject(p.FpGroups),
                 p.MaxExpr, p.OrderBy, p.InsertColumns, p.InsertSelect, p.ExcludedInfo))
 
@@ -677,7 +677,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
                             stageOk = String.Equals(p.FingerprintFrom(_tgt.FillTable(p.FingerprintSql(p.StageQ)).Rows(0),
                                              rows), p.StagedFp, StringComparison.Ordinal)
                         Catch ex As SqlClient.SqlException When Not _opt.Token.IsCancellationRequested AndAlso
-                                                                Not SilaReferenceSql.IsConnectionLost(ex, _tgt)
+                                                                Not VelratoReferenceSql.IsConnectionLost(ex, _tgt)
                             stageOk = False
                         End Try
                     End If
@@ -714,7 +714,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
 #Region "Step 12 swap"
 
         Private Sub Fail(p As RefTablePlan, message As String)
-            Dim f As New SilaReferenceTableFailure() With {.Table = p.Key, .Reason = SilaReferenceSql.FirstLine(message)}
+            Dim f As New VelratoReferenceTableFailure() With {.Table = p.Key, .Reason = VelratoReferenceSql.FirstLine(message)}
             Res.Failures.Add(f)
             Try
                 _tgt.NonQuery("UPDATE sila_ref.TableState SET LastError = @e WHERE SchemaName = @s AND TableName = @t", 0,
@@ -740,7 +740,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
             ' the stage tables left over are dropped
             For Each er As DataRow In _tgt.FillTable(
                 "SELECT name FROM sys.tables WHERE schema_id = SCHEMA_ID(N'sila_ref_stg')").Rows
-                _tgt.NonQuery("DROP TABLE " & SilaReferenceSql.Q("sila_ref_stg", Convert.ToString(er("name"), CultureInfo.InvariantCulture)))
+                _tgt.NonQuery("DROP TABLE " & VelratoReferenceSql.Q("sila_ref_stg", Convert.ToString(er("name"), CultureInfo.InvariantCulture)))
             Next
 
             ' the company name is recorded in the catalog when the copy has the

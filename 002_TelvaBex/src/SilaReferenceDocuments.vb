@@ -71,8 +71,8 @@ Public NotInheritable Class SilaReferenceDocuments
 
         ' Both values are read on the calling thread and captured, so the worker uses the company
         ' source and the user current at request time.
-        Dim server As String = SilaReadOnlyDataLoader.CaptureCompanySource()
-        Dim userNo As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim server As String = VelratoReadOnlyDataLoader.CaptureCompanySource()
+        Dim userNo As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
 
         Dim oThread As New Thread(Sub()
                                       Dim result As SilaReferencePreview

@@ -37,14 +37,14 @@ Public NotInheritable Class SilaReferenceGuard
         If candidate.Length <= 120 Then
             Return candidate
         End If
-        Return candidate.Substring(0, 100) & "_" & SilaReferenceSql.Sha256Hex(tableName).Substring(0, 12)
+        Return candidate.Substring(0, 100) & "_" & VelratoReferenceSql.Sha256Hex(tableName).Substring(0, 12)
     End Function
 
     ''' <summary>One trigger that refuses any change, unless the key is in the session context.</summary>
     Friend Shared Function DmlTriggerSql(ByVal schemaName As String, ByVal tableName As String, ByVal keyHex As String) As String
         ' Any change to this text, even whitespace, no longer matches the stored definition
         ' after Norm. Every guard trigger is then dropped and recreated on the next Apply.
-        Return "CREATE TRIGGER " & SilaReferenceSql.Q(schemaName, TriggerNameFor(tableName)) & " ON " & SilaReferenceSql.Q(schemaName, tableName) & Chr(10) &
+        Return "CREATE TRIGGER " & VelratoReferenceSql.Q(schemaName, TriggerNameFor(tableName)) & " ON " & VelratoReferenceSql.Q(schemaName, tableName) & Chr(10) &
                "AFTER INSERT, UPDATE, DELETE AS" & Chr(10) &
                "BEGIN" & Chr(10) &
                "  SET NOCOUNT ON;" & Chr(10) &
@@ -59,7 +59,7 @@ Public NotInheritable Class SilaReferenceGuard
         ' Creating or dropping a table trigger is itself a CREATE_TRIGGER or DROP_TRIGGER
         ' event. Once this trigger exists, Apply and Remove succeed only on a session that
         ' carries the key.
-        Return "CREATE TRIGGER " & SilaReferenceSql.Q(DdlTriggerName) & " ON DATABASE" & Chr(10) &
+        Return "CREATE TRIGGER " & VelratoReferenceSql.Q(DdlTriggerName) & " ON DATABASE" & Chr(10) &
                "FOR CREATE_TABLE, ALTER_TABLE, DROP_TABLE, CREATE_VIEW, ALTER_VIEW, DROP_VIEW, CREATE_PROCEDURE, ALTER_PROCEDURE, DROP_PROCEDURE," & Chr(10) &
                "    CREATE_FUNCTION, ALTER_FUNCTION, DROP_FUNCTION, CREATE_TRIGGER, ALTER_TRIGGER, DROP_TRIGGER, CREATE_INDEX, ALTER_INDEX, DROP_INDEX," & Chr(10) &
                "    CREATE_SCHEMA, ALTER_SCHEMA, DROP_SCHEMA, CREATE_TYPE, DROP_TYPE, CREATE_SYNONYM, DROP_SYNONYM, RENAME AS" & Chr(10) &
@@ -86,14 +86,14 @@ Public NotInheritable Class SilaReferenceGuard
                                  ByVal token As CancellationToken) As VelratoReferenceGuardResult
         Dim r As New VelratoReferenceGuardResult()
         Try
-            Using db As VelratoReferenceDb = SilaReferenceCatalog.OpenEngineSession(targetConnectionString, "SilaReferenceCopy", token, 300)
+            Using db As VelratoReferenceDb = VelratoReferenceCatalog.OpenEngineSession(targetConnectionString, "SilaReferenceCopy", token, 300)
                 ApplyOn(db, policy, r)
             End Using
         Catch ex As OperationCanceledException
             r.Status = VelratoReferenceStatus.Cancelled
         Catch ex As Exception
             r.Status = VelratoReferenceStatus.Failed
-            r.Message = SilaReferenceSql.FirstLine(ex.Message)
+            r.Message = VelratoReferenceSql.FirstLine(ex.Message)
         End Try
         Return r
     End Function
@@ -101,7 +101,7 @@ Public NotInheritable Class SilaReferenceGuard
     Friend Shared Sub ApplyOn(ByVal db As VelratoReferenceDb, ByVal policy As VelratoReferencePolicy,
                               ByVal r As VelratoReferenceGuardResult)
         ' Without a key this is not a reference copy, and nothing in it is touched.
-        Dim keyHex As String = SilaReferenceCatalog.ReadGuardKey(db)
+        Dim keyHex As String = VelratoReferenceCatalog.ReadGuardKey(db)
         If String.IsNullOrEmpty(keyHex) Then
             r.Status = VelratoReferenceStatus.NotAReference
             r.Message = "The database has no reference bookkeeping (no guard key)."
@@ -149,7 +149,7 @@ Public NotInheritable Class SilaReferenceGuard
                 End If
                 ' CREATE TRIGGER fails when the name already exists, so the old trigger is
                 ' dropped first.
-                db.NonQuery("DROP TRIGGER " & SilaReferenceSql.Q(sch, TriggerNameFor(tbl)))
+                db.NonQuery("DROP TRIGGER " & VelratoReferenceSql.Q(sch, TriggerNameFor(tbl)))
                 r.TriggersReplaced += 1
             Else
                 r.TriggersCreated += 1
@@ -162,7 +162,7 @@ Public NotInheritable Class SilaReferenceGuard
         For Each pair As KeyValuePair(Of String, String) In current
             If Not desired.Contains(pair.Key) Then
                 Dim parts() As String = pair.Key.Split("|"c)
-                db.NonQuery("DROP TRIGGER " & SilaReferenceSql.Q(parts(0), parts(1)))
+                db.NonQuery("DROP TRIGGER " & VelratoReferenceSql.Q(parts(0), parts(1)))
                 r.TriggersRemoved += 1
             End If
         Next
@@ -177,7 +177,7 @@ Public NotInheritable Class SilaReferenceGuard
             db.NonQuery(ddlDefinition)
             r.TriggersCreated += 1
         ElseIf Not String.Equals(current2, Norm(ddlDefinition), StringComparison.Ordinal) Then
-            db.NonQuery("DROP TRIGGER " & SilaReferenceSql.Q(DdlTriggerName) & " ON DATABASE")
+            db.NonQuery("DROP TRIGGER " & VelratoReferenceSql.Q(DdlTriggerName) & " ON DATABASE")
             db.NonQuery(ddlDefinition)
             r.TriggersReplaced += 1
         End If
@@ -190,7 +190,7 @@ Public NotInheritable Class SilaReferenceGuard
     Public Shared Function Remove(ByVal targetConnectionString As String, ByVal token As CancellationToken) As VelratoReferenceGuardResult
         Dim r As New VelratoReferenceGuardResult()
         Try
-            Using db As VelratoReferenceDb = SilaReferenceCatalog.OpenEngineSession(targetConnectionString, "SilaReferenceCopy", token, 300)
+            Using db As VelratoReferenceDb = VelratoReferenceCatalog.OpenEngineSession(targetConnectionString, "SilaReferenceCopy", token, 300)
                 ' All prefixed triggers are dropped whatever the policy says. The DDL trigger
                 ' goes last, so it still covers the table trigger drops before it.
                 Dim triggers As DataTable = db.FillTable(
@@ -198,19 +198,19 @@ Public NotInheritable Class SilaReferenceGuard
                     "FROM sys.triggers tr JOIN sys.tables t ON t.object_id = tr.parent_id JOIN sys.schemas s ON s.schema_id = t.schema_id " &
                     "WHERE tr.parent_class = 1 AND LEFT(tr.name, " & TriggerPrefix.Length.ToString(CultureInfo.InvariantCulture) & ") = N'" & TriggerPrefix & "'")
                 For Each row As DataRow In triggers.Rows
-                    db.NonQuery("DROP TRIGGER " & SilaReferenceSql.Q(Convert.ToString(row("sch"), CultureInfo.InvariantCulture),
+                    db.NonQuery("DROP TRIGGER " & VelratoReferenceSql.Q(Convert.ToString(row("sch"), CultureInfo.InvariantCulture),
                                                                      Convert.ToString(row("trg"), CultureInfo.InvariantCulture)))
                     r.TriggersRemoved += 1
                 Next
                 ' IF EXISTS lets Remove run again on a database that has no DDL trigger.
                 db.NonQuery("IF EXISTS (SELECT 1 FROM sys.triggers WHERE parent_class = 0 AND name = N'SILA_REF_DDL_GUARD') " &
-                            "DROP TRIGGER " & SilaReferenceSql.Q(DdlTriggerName) & " ON DATABASE")
+                            "DROP TRIGGER " & VelratoReferenceSql.Q(DdlTriggerName) & " ON DATABASE")
             End Using
         Catch ex As OperationCanceledException
             r.Status = VelratoReferenceStatus.Cancelled
         Catch ex As Exception
             r.Status = VelratoReferenceStatus.Failed
-            r.Message = SilaReferenceSql.FirstLine(ex.Message)
+            r.Message = VelratoReferenceSql.FirstLine(ex.Message)
         End Try
         Return r
     End Function
@@ -268,7 +268,7 @@ Public NotInheritable Class SilaReferenceGuard
                     Dim oid As Integer = Convert.ToInt32(tr("oid"), CultureInfo.InvariantCulture)
                     Dim fullName As String = sch & "." & tbl
                     Dim allowed As Boolean = policy.GuardAllowReason(sch, tbl) IsNot Nothing
-                    Dim qt As String = SilaReferenceSql.Q(sch, tbl)
+                    Dim qt As String = VelratoReferenceSql.Q(sch, tbl)
 
                     If colOf.ContainsKey(oid) Then
                         Dim plainCol As String = Nothing
@@ -346,7 +346,7 @@ Public NotInheritable Class SilaReferenceGuard
             r.Status = VelratoReferenceStatus.Cancelled
         Catch ex As Exception
             r.Status = VelratoReferenceStatus.Failed
-            r.Message = SilaReferenceSql.FirstLine(ex.Message)
+            r.Message = VelratoReferenceSql.FirstLine(ex.Message)
         End Try
         Return r
     End Function
@@ -360,7 +360,7 @@ Public NotInheritable Class SilaReferenceGuard
         ' An identity column is never used, since inserting or updating it explicitly would
         ' fail for a reason other than the guard.
         If hasPlainColumn Then
-            Dim col As String = SilaReferenceSql.Q(plainColumn)
+            Dim col As String = VelratoReferenceSql.Q(plainColumn)
             statements.Add("UPDATE " & quotedTable & " SET " & col & " = " & col & " WHERE 1 = 0")
             ' INSERT ... SELECT from the same table with a false filter inserts nothing, so no
             ' values are needed for NOT NULL columns.

@@ -886,7 +886,7 @@ Public NotInheritable Class SilaReferenceManager
                      "جهّز هذا الجهاز للعمل دون اتصال أولًا، ثم فعّل المرجع.")
         End If
         Dim busyText As String = String.Empty
-        Dim owner = SilaOfflineShell.OpenStoreAnyState(Env.OfflineRoot(), companyKey, Env.MachineHash(), busyText)
+        Dim owner = VelratoOfflineShell.OpenStoreAnyState(Env.OfflineRoot(), companyKey, Env.MachineHash(), busyText)
         If owner Is Nothing Then
             Return R(SilaReferenceManagerCode.StoreBusy,
                      "بيانات العمل دون اتصال مفتوحة في شاشة أخرى. أغلقها ثم أعد المحاولة.", busyText)
@@ -897,7 +897,7 @@ Public NotInheritable Class SilaReferenceManager
                           "جهّز هذا الجهاز للعمل دون اتصال أولًا، ثم فعّل المرجع.")
             End If
             ' A stopped computer gets no reference of its own either.
-            If SilaOfflineDeviceState.IsStopped(owner) Then
+            If VelratoOfflineDeviceState.IsStopped(owner) Then
                 Return R(SilaReferenceManagerCode.DeviceStopped,
                           "هذا الجهاز موقوف من المدير، فلا يُفعَّل عليه المرجع. استأنفه أولًا.")
             End If
@@ -1135,7 +1135,7 @@ Public NotInheritable Class SilaReferenceManager
                        "أُلغي تجهيز المرجع. اضغط «تفعيل المرجع» ليكمل من حيث توقف.")
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             result = R(SilaReferenceManagerCode.Failed,
-                       "حدث خطأ غير متوقع في المرجع؛ النسخة السابقة باقية كما هي.", ex.GetType().Name & ": " & SilaReferenceSql.FirstLine(ex.Message))
+                       "حدث خطأ غير متوقع في المرجع؛ النسخة السابقة باقية كما هي.", ex.GetType().Name & ": " & VelratoReferenceSql.FirstLine(ex.Message))
         End Try
         ' result is always set here, because every path through the Try either returns or
         ' assigns it.
@@ -1200,7 +1200,7 @@ Public NotInheritable Class SilaReferenceManager
                     ' Not every Windows version can carry the package:
                     ' if a usable instance exists here, the reference
                     ' makes do with it; if not, nothing is installed.
-                    Dim candidate As SilaLocalSqlCandidate = If(p.Resolution IsNot Nothing,
+                    Dim candidate As VelratoLocalSqlCandidate = If(p.Resolution IsNot Nothing,
                         p.Resolution.Candidates.FirstOrDefault(Function(c) c.CanCreateDatabase AndAlso Not c.IsCompanyServer),
                         Nothing)
                     If candidate IsNot Nothing Then
@@ -1282,17 +1282,17 @@ Public NotInheritable Class SilaReferenceManager
             ' default location.
             If engineText = "localdb" Then
                 dataFolder = Env.DatabaseFolder()
-                If SilaReferenceCatalog.NormalizeDataFolder(dataFolder) Is Nothing Then
+                If VelratoReferenceCatalog.NormalizeDataFolder(dataFolder) Is Nothing Then
                     dataFolder = Nothing
                     st.FolderFallback = True
                 End If
             End If
-            Dim created = SilaReferenceCatalog.CreateDatabase(targetCs, dbName, p.Source.Collation, dataFolder)
+            Dim created = VelratoReferenceCatalog.CreateDatabase(targetCs, dbName, p.Source.Collation, dataFolder)
             ' A creation that failed in the reference's own folder is tried once more in the
             ' engine's default location, and success there sets FolderFallback. A creation
             ' that already had no folder is not retried.
             If Not created.Success AndAlso dataFolder IsNot Nothing Then
-                created = SilaReferenceCatalog.CreateDatabase(targetCs, dbName, p.Source.Collation, Nothing)
+                created = VelratoReferenceCatalog.CreateDatabase(targetCs, dbName, p.Source.Collation, Nothing)
                 If created.Success Then
                     st.FolderFallback = True
                 End If
@@ -1306,7 +1306,7 @@ Public NotInheritable Class SilaReferenceManager
             WriteState(folder, st)
         End If
         ' Runs for a reused database as well as for a new one.
-        Dim initialized = SilaReferenceCatalog.Initialize(targetCat, dbName)
+        Dim initialized = VelratoReferenceCatalog.Initialize(targetCat, dbName)
         If Not initialized.Success Then
             Return R(SilaReferenceManagerCode.EngineFailed,
                      "تعذر إنشاء قاعدة المرجع على هذا الجهاز. أعد المحاولة، وإن تكرر ذلك تواصل مع دعم سيلا.",
@@ -1326,7 +1326,7 @@ Public NotInheritable Class SilaReferenceManager
             Return m
         End If
 
-        Dim info = SilaReferenceCatalog.Read(targetCat)
+        Dim info = VelratoReferenceCatalog.Read(targetCat)
         ' A refresh that reported success is still refused when the catalog is missing or
         ' unusable, so no pointer is written for it.
         If Not info.Exists OrElse Not info.IsUsable Then
@@ -1509,7 +1509,7 @@ Public NotInheritable Class SilaReferenceManager
             Catch ex As OperationCanceledException
                 outcome = R(SilaReferenceManagerCode.Cancelled, "توقف تحديث المرجع قبل أن يكتمل. النسخة السابقة تبقى صالحة للقراءة.")
             Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
-                outcome = R(SilaReferenceManagerCode.Failed, "تعذر تحديث المرجع هذه المرة. النسخة السابقة تبقى صالحة للقراءة.", ex.GetType().Name & ": " & SilaReferenceSql.FirstLine(ex.Message))
+                outcome = R(SilaReferenceManagerCode.Failed, "تعذر تحديث المرجع هذه المرة. النسخة السابقة تبقى صالحة للقراءة.", ex.GetType().Name & ": " & VelratoReferenceSql.FirstLine(ex.Message))
             End Try
             ' Stamped after every attempt, including failed and cancelled ones, so a failing
             ' refresh is retried at most once per interval instead of on every cycle.
@@ -1573,7 +1573,7 @@ Public NotInheritable Class SilaReferenceManager
             m.Refresh = copy
             Return m
         End If
-        Dim info = SilaReferenceCatalog.Read(targetCat)
+        Dim info = VelratoReferenceCatalog.Read(targetCat)
         st.AsOfUtc = If(info.AsOfUtc, copy.AsOfUtc)
         st.LastRefreshUtc = DateTime.UtcNow
         ' The table count changes only when the catalog exists; otherwise the previous count
@@ -1765,7 +1765,7 @@ Public NotInheritable Class SilaReferenceManager
                             ' An absent database is not an error; the files are still removed.
                             If Scalar(cs, "SELECT DB_ID(@n)", 30,
                                       New SqlClient.SqlParameter("@n", SqlDbType.NVarChar, 128) With {.Value = dbName}) IsNot Nothing Then
-                                Dim dropped = SilaReferenceCatalog.DropReference(WithCatalog(cs, dbName), dbName)
+                                Dim dropped = VelratoReferenceCatalog.DropReference(WithCatalog(cs, dbName), dbName)
                                 ' A database that DropReference does not accept as a reference
                                 ' is left in place and noted. The files are removed anyway.
                                 If dropped.Status = VelratoReferenceStatus.NotAReference Then
@@ -1779,7 +1779,7 @@ Public NotInheritable Class SilaReferenceManager
                             End If
                         Catch ex As Exception When TypeOf ex Is SqlClient.SqlException OrElse TypeOf ex Is InvalidOperationException
                             Return R(SilaReferenceManagerCode.RemoveFailed,
-                                     "تعذرت إزالة المرجع الآن. أغلق «الاستعلام والتقارير» إن كانت مفتوحة ثم أعد المحاولة.", ex.GetType().Name & " " & SilaReferenceSql.FirstLine(ex.Message))
+                                     "تعذرت إزالة المرجع الآن. أغلق «الاستعلام والتقارير» إن كانت مفتوحة ثم أعد المحاولة.", ex.GetType().Name & " " & VelratoReferenceSql.FirstLine(ex.Message))
                         End Try
                     End If
                 End If

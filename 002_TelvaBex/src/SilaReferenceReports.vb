@@ -164,11 +164,11 @@ Public NotInheritable Class SilaReferenceReports
         ' Checks run cheapest-first and any False stops the chain.
         If SilaReferenceMode.NeedsOnlineSignIn Then Return False
         Try
-            If Not SilaModuleAccessService.PermissionAvailable(entry.Key) Then Return False
-            If Not SilaModuleAccessService.PermissionLicenseAllowed(entry.Key, False) Then Return False
+            If Not VelratoModuleAccessService.PermissionAvailable(entry.Key) Then Return False
+            If Not VelratoModuleAccessService.PermissionLicenseAllowed(entry.Key, False) Then Return False
             ' An administrator skips the page, group and key gates but still needs availability
             ' and licence.
-            If SilaWorkspaceEffectiveAccessPolicy.IsAdministrator(SilaWorkspaceAuthorizationService.CurrentUserNumber()) Then Return True
+            If SilaWorkspaceEffectiveAccessPolicy.IsAdministrator(VelratoWorkspaceAuthorizationService.CurrentUserNumber()) Then Return True
             For Each page In New String() {entry.RibbonPage, entry.RibbonGroup, entry.Key}
                 ' Blank gates are skipped rather than denied.
                 If String.IsNullOrWhiteSpace(page) Then Continue For
@@ -229,7 +229,7 @@ Public NotInheritable Class SilaReferenceReports
         If owner IsNot Nothing Then
             ' Placement is set before Show so the form does not appear first at its default
             ' position.
-            SilaFormPlacement.CenterOnOwner(frm, owner, False)
+            VelratoFormPlacement.CenterOnOwner(frm, owner, False)
             frm.Show(owner)
         Else
             frm.Show()

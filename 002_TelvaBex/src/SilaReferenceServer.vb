@@ -158,7 +158,7 @@ Public Class SilaReferenceEnvironment
     Public Overridable Function OfflineRoot() As String
 
         ' The delegate is invoked on every call, so the path is not cached here.
-        Return SilaReferenceSession.OfflineRoot.Invoke()
+        Return VelratoReferenceSession.OfflineRoot.Invoke()
 
     End Function
 
@@ -284,7 +284,7 @@ Public Class SilaReferenceEnvironment
     ''' <returns>النسخة المختارة.</returns>
     Public Overridable Function Resolve(ByVal companyDataSource As String, ByVal token As Threading.CancellationToken) As VelratoLocalEngineResolution
 
-        Return SilaReferenceLocalEngine.ResolveCore(Engine, companyDataSource, token)
+        Return VelratoReferenceLocalEngine.ResolveCore(Engine, companyDataSource, token)
 
     End Function
 
@@ -292,7 +292,7 @@ Public Class SilaReferenceEnvironment
     ''' <returns>الخطة.</returns>
     Public Overridable Function InstallPlan() As VelratoLocalEnginePlan
 
-        Dim package As SilaLocalDbPackage = SilaReferenceLocalEngineInstaller.PlannedPackage(Engine)
+        Dim package As VelratoLocalDbPackage = VelratoReferenceLocalEngineInstaller.PlannedPackage(Engine)
         ' When no package is planned, the plan carries only Published = False, and its size
         ' and version stay at their defaults.
         If package Is Nothing Then Return New VelratoLocalEnginePlan() With {.Published = False}
@@ -308,7 +308,7 @@ Public Class SilaReferenceEnvironment
     ''' <returns>نتيجة التنصيب.</returns>
     Public Overridable Function Install(ByVal progress As Action(Of String), ByVal token As Threading.CancellationToken) As VelratoLocalEngineInstallResult
 
-        Return SilaReferenceLocalEngineInstaller.InstallCore(Engine, progress, String.Empty, token)
+        Return VelratoReferenceLocalEngineInstaller.InstallCore(Engine, progress, String.Empty, token)
 
     End Function
 
@@ -317,7 +317,7 @@ Public Class SilaReferenceEnvironment
     ''' <returns>النتيجة.</returns>
     Public Overridable Function EnsureInstance(ByVal token As Threading.CancellationToken) As VelratoLocalEngineInstanceResult
 
-        Return SilaReferenceLocalEngine.EnsureCore(Engine, token)
+        Return VelratoReferenceLocalEngine.EnsureCore(Engine, token)
 
     End Function
 
@@ -328,14 +328,14 @@ Public Class SilaReferenceEnvironment
 
         ' This uses the overridable InstanceName, so a subclass that overrides it changes
         ' which instance is removed.
-        Return SilaReferenceLocalEngine.RemoveCore(Engine, Me.InstanceName, token)
+        Return VelratoReferenceLocalEngine.RemoveCore(Engine, Me.InstanceName, token)
 
     End Function
 
     ''' <summary>اسم نسخة المعرفة.</summary>
     Public Overridable ReadOnly Property InstanceName As String
         Get
-            Return SilaReferenceLocalEngine.InstanceNameOf(Engine)
+            Return VelratoReferenceLocalEngine.InstanceNameOf(Engine)
         End Get
     End Property
 
@@ -343,7 +343,7 @@ Public Class SilaReferenceEnvironment
     ''' <returns>المجلد.</returns>
     Public Overridable Function DatabaseFolder() As String
 
-        Return SilaReferenceLocalEngine.DatabaseFolder(Engine)
+        Return VelratoReferenceLocalEngine.DatabaseFolder(Engine)
 
     End Function
 

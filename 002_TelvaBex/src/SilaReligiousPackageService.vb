@@ -57,18 +57,18 @@ Public NotInheritable Class SilaReligiousSnapshotFactory
         Dim tomorrow = package.FindDay(selectedCity.Code, libyaNow.Date.AddDays(1))
 
         snapshot.Times = today.Times
-        snapshot.HijriDay = SilaReligiousContentService.FindHijriDay(package, libyaNow.Date)
+        snapshot.HijriDay = VelratoReligiousContentService.FindHijriDay(package, libyaNow.Date)
         snapshot.NextPrayer = SilaReligiousDayCalculator.GetNextPrayer(today, tomorrow, libyaNow)
         If snapshot.NextPrayer IsNot Nothing Then
             snapshot.Countdown = snapshot.NextPrayer.OccursAt.Subtract(libyaNow)
         End If
         snapshot.DisplayPeriod = SilaReligiousDayCalculator.GetDisplayPeriod(previous, today, tomorrow, libyaNow)
-        snapshot.DailyContent = SilaReligiousContentService.SelectDailyContent(package, libyaNow.Date)
-        snapshot.CarouselItems = SilaReligiousContentService.GetCarouselItems(package)
-        snapshot.QuranCarouselItems = SilaReligiousContentService.GetQuranCarouselItems(package)
-        snapshot.DevotionalCarouselItems = SilaReligiousContentService.GetDevotionalCarouselItems(package)
+        snapshot.DailyContent = VelratoReligiousContentService.SelectDailyContent(package, libyaNow.Date)
+        snapshot.CarouselItems = VelratoReligiousContentService.GetCarouselItems(package)
+        snapshot.QuranCarouselItems = VelratoReligiousContentService.GetQuranCarouselItems(package)
+        snapshot.DevotionalCarouselItems = VelratoReligiousContentService.GetDevotionalCarouselItems(package)
         snapshot.AdvanceReminders = SilaReligiousReminderResolver.Resolve(package, selectedCity.Code, libyaNow)
-        snapshot.Occasions = SilaReligiousContentService.ResolveOccasions(package, libyaNow.Date)
+        snapshot.Occasions = VelratoReligiousContentService.ResolveOccasions(package, libyaNow.Date)
         snapshot.IsAvailable = True
         snapshot.StatusMessage = String.Empty
         Return snapshot
@@ -128,7 +128,7 @@ Public NotInheritable Class SilaReligiousPackageReaderAdapter
 
     Public Function Load(packagePath As String,
                          publicKeys As IDictionary(Of String, String)) As SilaReligiousPackage Implements ISilaReligiousPackageLoader.Load
-        Return SilaReligiousPackageReader.Load(packagePath, publicKeys)
+        Return VelratoReligiousPackageReader.Load(packagePath, publicKeys)
     End Function
 End Class
 

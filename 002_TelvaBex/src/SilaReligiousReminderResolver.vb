@@ -47,7 +47,7 @@ Public NotInheritable Class SilaReligiousReminderResolver
             ' The rule is matched against the future event date, while the reminder is shown on
             ' the source date. For example, with DaysBefore 1 a Sunday source date targets Monday.
             Dim targetDate As Date = sourceDate.Date.AddDays(rule.DaysBefore)
-            Dim hijriDay As SilaReligiousHijriDay = SilaReligiousContentService.FindHijriDay(package, targetDate)
+            Dim hijriDay As SilaReligiousHijriDay = VelratoReligiousContentService.FindHijriDay(package, targetDate)
             Dim prayer As SilaReligiousPrayerName
             If Not Matches(rule, targetDate, hijriDay) OrElse Not TryResolvePrayer(rule.AnchorPrayer, prayer) Then
                 Continue For

@@ -69,7 +69,7 @@ Public NotInheritable Class SilaReligiousSettingsRepository
     End Function
 
     Public Sub EnsureSchema()
-        SilaStartupSchemaGate.EnsureOnce(
+        VelratoStartupSchemaGate.EnsureOnce(
             NameOf(SilaReligiousSettingsRepository) & ".EnsureSchema",
             _connectionString,
             Sub()

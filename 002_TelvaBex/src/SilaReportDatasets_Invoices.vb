@@ -51,12 +51,12 @@ Friend NotInheritable Class SilaInvoiceHeadersProvider
         metadata.Dimensions.Add(New SilaReportFieldMetadata With {.Key = "store_name", .Caption = "المخزن", .Type = "text"})
         ' The condition must stay identical to the one in Load, so an advertised branch_name
         ' dimension is always a returned column.
-        If SilaReportStudioColumnProbe.Exists(ctx, "dbo.TblFatora", "BranchID") AndAlso SilaReportStudioColumnProbe.Exists(ctx, "dbo.TblBranch", "BranchName") Then
+        If VelratoReportStudioColumnProbe.Exists(ctx, "dbo.TblFatora", "BranchID") AndAlso VelratoReportStudioColumnProbe.Exists(ctx, "dbo.TblBranch", "BranchName") Then
             metadata.Dimensions.Add(New SilaReportFieldMetadata With {.Key = "branch_name", .Caption = "الفرع", .Type = "text"})
         End If
         ' Must match the TreeID_Mandob check in Load, or salesman_name is described but never
         ' returned.
-        If SilaReportStudioColumnProbe.Exists(ctx, "dbo.TblFatora", "TreeID_Mandob") Then
+        If VelratoReportStudioColumnProbe.Exists(ctx, "dbo.TblFatora", "TreeID_Mandob") Then
             metadata.Dimensions.Add(New SilaReportFieldMetadata With {.Key = "salesman_name", .Caption = "المندوب", .Type = "text"})
         End If
         metadata.Dimensions.Add(New SilaReportFieldMetadata With {.Key = "payment_status", .Caption = "حالة السداد", .Type = "text"})
@@ -125,10 +125,10 @@ Friend NotInheritable Class SilaInvoiceHeadersProvider
         sql.Append(", (SELECT t.TreeName FROM dbo.TblTree t WHERE t.TreeID=a.TreeID) AS account_name, ")
         sql.Append("(SELECT t.TreeNum FROM dbo.TblTree t WHERE t.TreeID=a.TreeID) AS account_number, ")
         sql.Append("(SELECT st.StoreName FROM dbo.TblStore st WHERE st.StoreID=a.StoreID) AS store_name")
-        If SilaReportStudioColumnProbe.Exists(ctx, "dbo.TblFatora", "BranchID") AndAlso SilaReportStudioColumnProbe.Exists(ctx, "dbo.TblBranch", "BranchName") Then
+        If VelratoReportStudioColumnProbe.Exists(ctx, "dbo.TblFatora", "BranchID") AndAlso VelratoReportStudioColumnProbe.Exists(ctx, "dbo.TblBranch", "BranchName") Then
             sql.Append(", (SELECT br.BranchName FROM dbo.TblBranch br WHERE br.BranchID=a.BranchID) AS branch_name")
         End If
-        If SilaReportStudioColumnProbe.Exists(ctx, "dbo.TblFatora", "TreeID_Mandob") Then
+        If VelratoReportStudioColumnProbe.Exists(ctx, "dbo.TblFatora", "TreeID_Mandob") Then
             sql.Append(", (SELECT sm.TreeName FROM dbo.TblTree sm WHERE sm.TreeID=a.TreeID_Mandob) AS salesman_name")
         End If
         ' A NULL FatoraType is treated as 0, the cash status.
@@ -162,7 +162,7 @@ Friend NotInheritable Class SilaInvoiceHeadersProvider
         ' Sorts by canonical type within each date, then by invoice number.
         sql.Append(" ORDER BY a.DocumentDate,s.DocumentType,a.FatoraID")
 
-        Return SilaReportScopedReader.Read(ctx, sql.ToString(), parameters, token)
+        Return VelratoReportScopedReader.Read(ctx, sql.ToString(), parameters, token)
     End Function
 End Class
 
@@ -216,7 +216,7 @@ Friend NotInheritable Class SilaInvoiceLinesProvider
         metadata.Dimensions.Add(New SilaReportFieldMetadata With {.Key = "account_number", .Caption = "رقم الحساب", .Type = "text"})
         metadata.Dimensions.Add(New SilaReportFieldMetadata With {.Key = "document_no", .Caption = "رقم المستند", .Type = "text"})
         ' Must match the branch condition in Load so the described branch_name is returned.
-        If SilaReportStudioColumnProbe.Exists(ctx, "dbo.TblFatora", "BranchID") AndAlso SilaReportStudioColumnProbe.Exists(ctx, "dbo.TblBranch", "BranchName") Then
+        If VelratoReportStudioColumnProbe.Exists(ctx, "dbo.TblFatora", "BranchID") AndAlso VelratoReportStudioColumnProbe.Exists(ctx, "dbo.TblBranch", "BranchName") Then
             metadata.Dimensions.Add(New SilaReportFieldMetadata With {.Key = "branch_name", .Caption = "الفرع", .Type = "text"})
         End If
 
@@ -271,7 +271,7 @@ Friend NotInheritable Class SilaInvoiceLinesProvider
         sql.Append("(SELECT t.TreeName FROM dbo.TblTree t WHERE t.TreeID=a.TreeID) AS account_name, ")
         sql.Append("(SELECT t.TreeNum FROM dbo.TblTree t WHERE t.TreeID=a.TreeID) AS account_number, ")
         sql.Append("ISNULL(a.DocumentNo,N'') AS document_no")
-        If SilaReportStudioColumnProbe.Exists(ctx, "dbo.TblFatora", "BranchID") AndAlso SilaReportStudioColumnProbe.Exists(ctx, "dbo.TblBranch", "BranchName") Then
+        If VelratoReportStudioColumnProbe.Exists(ctx, "dbo.TblFatora", "BranchID") AndAlso VelratoReportStudioColumnProbe.Exists(ctx, "dbo.TblBranch", "BranchName") Then
             sql.Append(", (SELECT br.BranchName FROM dbo.TblBranch br WHERE br.BranchID=a.BranchID) AS branch_name")
         End If
         ' quantity is the base-unit amount and unit_quantity is in the line's own unit.
@@ -305,6 +305,6 @@ Friend NotInheritable Class SilaInvoiceLinesProvider
         ' a date, then by invoice and line.
         sql.Append(" ORDER BY a.DocumentDate,a.DocumentType,a.FatoraID,l.IDNumber")
 
-        Return SilaReportScopedReader.Read(ctx, sql.ToString(), parameters, token)
+        Return VelratoReportScopedReader.Read(ctx, sql.ToString(), parameters, token)
     End Function
 End Class

@@ -28,12 +28,12 @@ Public NotInheritable Class SilaReportDimensions
     ''' off.
     ''' </summary>
     Public Shared Function CostCentersVisible() As Boolean
-        Return SilaModuleAccessService.ScopeAvailable("CostCenters") AndAlso
+        Return VelratoModuleAccessService.ScopeAvailable("CostCenters") AndAlso
             Not SilaCostCenterSettings.IsExplicitlyOffCached()
     End Function
 
     Public Shared Function WorkOrdersVisible() As Boolean
-        Return SilaModuleAccessService.ScopeAvailable("WorkOrders")
+        Return VelratoModuleAccessService.ScopeAvailable("WorkOrders")
     End Function
 
     Public Shared Function ProjectsVisible() As Boolean

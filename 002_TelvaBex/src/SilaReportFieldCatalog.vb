@@ -370,10 +370,10 @@ Public NotInheritable Class SilaReportFieldCatalog
         If entry Is Nothing Then Return False
         ' Terms are split on spaces only. Both query and text go through the same normalization
         ' and lowercasing, so they compare in one form.
-        Dim terms = SilaCanonicalTerms.NormalizeArabic(If(query, "")).ToLowerInvariant().Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
+        Dim terms = VelratoCanonicalTerms.NormalizeArabic(If(query, "")).ToLowerInvariant().Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
         ' An empty or all-space query matches every entry.
         If terms.Length = 0 Then Return True
-        Dim haystack = SilaCanonicalTerms.NormalizeArabic(
+        Dim haystack = VelratoCanonicalTerms.NormalizeArabic(
             entry.Caption & " " & entry.Name & " " & entry.SectionCaption & " " & entry.Hint).ToLowerInvariant()
         ' Every term must appear somewhere in the text as a substring. Terms may match inside
         ' longer words and in any order.

@@ -21,8 +21,8 @@ Public NotInheritable Class SilaReportFilter
     Public ReadOnly Property Values As New List(Of JToken)
 
     Public Shared Function Parse(token As JObject, errors As List(Of String)) As SilaReportFilter
-        Dim keyText = SilaReportText.TrimTo(token.Value(Of String)("key"), 80)
-        Dim opText = SilaReportText.TrimTo(token.Value(Of String)("op"), 12)
+        Dim keyText = VelratoReportText.TrimTo(token.Value(Of String)("key"), 80)
+        Dim opText = VelratoReportText.TrimTo(token.Value(Of String)("op"), 12)
         ' A missing key is the only case that returns Nothing; every other error still returns a
         ' filter.
         If String.IsNullOrWhiteSpace(keyText) Then

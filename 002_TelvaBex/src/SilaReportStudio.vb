@@ -338,7 +338,7 @@ Public NotInheritable Class SilaReportStudio
                 End If
             End If
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "ReportStudio.Narrative", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "ReportStudio.Narrative", "", Nothing)
         End Try
         Return result
     End Function
@@ -361,7 +361,7 @@ Public NotInheritable Class SilaReportStudio
         ' المصدر الأصيل: التقارير على قوائم الواجهة مباشرة بلا مجموعة بيانات وسيطة.
         If parsed.Definition.SourceKind = "catalog" Then
             Try
-                Return SilaReportStudioCatalog.Run(ctx, parsed.Definition, token)
+                Return VelratoReportStudioCatalog.Run(ctx, parsed.Definition, token)
             Catch ex As OperationCanceledException
                 Throw
             Catch ex As UnauthorizedAccessException
@@ -372,7 +372,7 @@ Public NotInheritable Class SilaReportStudio
                 ' خطأ تحقّق صريح — ليس إخفاقًا نظاميًا.
                 Return Failed("UNAVAILABLE", ex.Message)
             Catch ex As Exception
-                SilaFailureDiagnostics.Capture(ex, "ReportStudio.NativeCatalog", "", Nothing)
+                VelratoFailureDiagnostics.Capture(ex, "ReportStudio.NativeCatalog", "", Nothing)
                 Return Failed("REPORT_FAILED", "تعذر قراءة المصدر الأصيل للتقرير.")
             End Try
         End If
@@ -383,10 +383,10 @@ Public NotInheritable Class SilaReportStudio
         End If
 
         If parsed.Definition.SourceKind = "query" Then
-            Return SilaReportStudioFreeQuery.Run(ctx, parsed.Definition, token)
+            Return VelratoReportStudioFreeQuery.Run(ctx, parsed.Definition, token)
         End If
 
-        Dim dataset = SilaReportDatasetRegistry.Find(parsed.Definition.SourceKey)
+        Dim dataset = VelratoReportDatasetRegistry.Find(parsed.Definition.SourceKey)
         If dataset Is Nothing Then
             Return Failed("UNKNOWN_DATASET", "مجموعة بيانات غير مسجلة: " & parsed.Definition.SourceKey)
         End If
@@ -799,10 +799,10 @@ Public NotInheritable Class SilaReportStudio
                                               Optional ByRef groupRows As List(Of List(Of DataRow)) = Nothing) As DataTable
         ' Dictionary enumeration order is not guaranteed, so a separate list keeps groups in
         ' first-seen order.
-        Dim groups As New Dictionary(Of SilaReportTypedKey, List(Of DataRow))()
-        Dim order As New List(Of SilaReportTypedKey)()
+        Dim groups As New Dictionary(Of VelratoReportTypedKey, List(Of DataRow))()
+        Dim order As New List(Of VelratoReportTypedKey)()
         For Each row In rows
-            Dim key = New SilaReportTypedKey(row, definition.GroupBy)
+            Dim key = New VelratoReportTypedKey(row, definition.GroupBy)
             Dim existing As List(Of DataRow) = Nothing
             If Not groups.TryGetValue(key, existing) Then
                 groups.Add(key, New List(Of DataRow)())
@@ -850,7 +850,7 @@ Public NotInheritable Class SilaReportStudio
     ''' <summary>يرتب بواسطة الترتيب المقرر، ترتيبًا آمنًا للنوعية.</summary>
     Private Shared Sub ApplySort(definition As VelratoReportDefinition, rows As List(Of DataRow))
         If definition.Sort.Count = 0 Then Return
-        Dim comparer As SilaReportValueComparer = SilaReportValueComparer.Instance
+        Dim comparer As VelratoReportValueComparer = VelratoReportValueComparer.Instance
         ' List.Sort is not stable, so rows that compare equal on every sort key may change order.
         rows.Sort(Function(a, b)
                       For Each item In definition.Sort

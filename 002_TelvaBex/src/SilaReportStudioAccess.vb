@@ -134,7 +134,7 @@ Public NotInheritable Class SilaReportStudioAccess
     Friend Shared Function CompanyHasAiLicence() As Boolean
         Try
             Using SilaExecutionUserContext.BeginCompanyServiceScope()
-                Return SilaModuleAccessService.HasSilaAiLicence()
+                Return VelratoModuleAccessService.HasSilaAiLicence()
             End Using
         Catch
             ' An error while checking the licence counts as no licence.
@@ -150,7 +150,7 @@ Public NotInheritable Class SilaReportStudioAccess
             .Actor = If(context Is Nothing, -1, context.Actor),
             .WorkspaceShellActive = context IsNot Nothing AndAlso
                                     Not context.IsWeb AndAlso
-                                    SilaWorkspaceAuthorizationService.CurrentUserNumber() = context.Actor AndAlso
+                                    VelratoWorkspaceAuthorizationService.CurrentUserNumber() = context.Actor AndAlso
                                     WorkspaceShellProbe IsNot Nothing AndAlso
                                     WorkspaceShellProbe(),
             .AiPermission = context IsNot Nothing AndAlso context.ReportAllowed("BarSilaAi"),

@@ -171,7 +171,7 @@ Friend NotInheritable Class SilaReportStudioAnalysis
         Catch ex As InvalidOperationException
             Return Failed("INVALID_DEFINITION", ex.Message)
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "ReportStudio.Analysis", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "ReportStudio.Analysis", "", Nothing)
             Return Failed("INVALID_RESULT", "تعذر بناء نتيجة التحليل.")
         End Try
     End Function

@@ -84,7 +84,7 @@ Friend NotInheritable Class SilaReportStudioDelivery
                     ' recipient. It is never stored or used.
                     If Not String.IsNullOrWhiteSpace(CStr(payload("phone"))) Then
                         Dim requestedPhone As String
-                        Try : requestedPhone = SilaWhatsAppE164.Normalize(SilaWhatsAppCenterPresenter.NormalizePhone("218", CStr(payload("phone"))))
+                        Try : requestedPhone = VelratoWhatsAppE164.Normalize(SilaWhatsAppCenterPresenter.NormalizePhone("218", CStr(payload("phone"))))
                         Catch : Throw New ArgumentException("رقم واتساب غير صالح.")
                         End Try
                         If requestedPhone <> CStr(row("Recipient")) Then Throw New DBConcurrencyException("رقم الإرسال مختلف عن الطلب المحفوظ؛ افتح معاينة جديدة.")
@@ -104,7 +104,7 @@ Friend NotInheritable Class SilaReportStudioDelivery
                 accountName = CStr(account("TreeName"))
                 Dim templateCode = CStr(Convert.ToString(account("ContCode"), CultureInfo.InvariantCulture))
                 Dim rawPhone = CStr(Convert.ToString(account("MobileNo"), CultureInfo.InvariantCulture))
-                isMissingAccountPhone = SilaWhatsAppE164.IsMissingAccountPhone(templateCode, rawPhone)
+                isMissingAccountPhone = VelratoWhatsAppE164.IsMissingAccountPhone(templateCode, rawPhone)
                 ' No delivery row is written yet. The caller must send again with a phone, and
                 ' that call goes through every check from the start.
                 If isMissingAccountPhone AndAlso String.IsNullOrWhiteSpace(CStr(payload("phone"))) Then
@@ -114,7 +114,7 @@ Friend NotInheritable Class SilaReportStudioDelivery
                 End If
                 ' A typed number for an account without a phone is read with country code 218. An
                 ' account's own number is read with its ContCode.
-                Try : normalized = SilaWhatsAppE164.Normalize(SilaWhatsAppCenterPresenter.NormalizePhone(If(isMissingAccountPhone, "218", templateCode), If(isMissingAccountPhone, CStr(payload("phone")), rawPhone)))
+                Try : normalized = VelratoWhatsAppE164.Normalize(SilaWhatsAppCenterPresenter.NormalizePhone(If(isMissingAccountPhone, "218", templateCode), If(isMissingAccountPhone, CStr(payload("phone")), rawPhone)))
                 Catch : Throw New ArgumentException("رقم واتساب غير صالح؛ اكتب رقمًا مع رمز الدولة.")
                 End Try
                 phone = normalized
@@ -143,7 +143,7 @@ Friend NotInheritable Class SilaReportStudioDelivery
             .ActualSizeBytes = pdf.LongLength, .Sha256 = pdfHash, .TemporaryBytes = pdf}
         Dim job = repo.Enqueue(New SilaWhatsAppEnqueueRequest With {.RequestId = requestId, .UserId = context.Actor, .RecipientE164 = phone, .Text = message,
             .SourceKind = "SilaAi.Report", .SourceId = runId.ToString("N") & ":" & accountId.ToString(CultureInfo.InvariantCulture), .MessageKind = SilaWhatsAppCenterPresenter.MessageKindForAttachment(attachment),
-            .CreatingDeviceFingerprint = SilaWhatsAppRuntimeComposition.CurrentDeviceFingerprint(), .AccountPhoneToSaveId = If(isMissingAccountPhone, accountId, CType(Nothing, Long?)), .Attachment = attachment})
+            .CreatingDeviceFingerprint = VelratoWhatsAppRuntimeComposition.CurrentDeviceFingerprint(), .AccountPhoneToSaveId = If(isMissingAccountPhone, accountId, CType(Nothing, Long?)), .Attachment = attachment})
         ' phone_not_saved is true only when the account had no phone and the queue did not store
         ' the typed one.
         Return Result(requestId, False, job.AccountPhoneWasSaved, isMissingAccountPhone AndAlso Not job.AccountPhoneWasSaved, CInt(job.Status))
@@ -198,7 +198,7 @@ Friend NotInheritable Class SilaReportStudioDelivery
         Dim contCode = Convert.ToString(recipientRow("ContCode")), mobileNo = Convert.ToString(recipientRow("MobileNo"))
         ' The recipient is tied to the account only while the account has a phone. Without one,
         ' the typed recipient is accepted.
-        If Not SilaWhatsAppE164.IsMissingAccountPhone(contCode, mobileNo) AndAlso SilaWhatsAppE164.Normalize(SilaWhatsAppCenterPresenter.NormalizePhone(contCode, mobileNo)) <> request.RecipientE164 Then Throw New DBConcurrencyException("تغير رقم المستلم.")
+        If Not VelratoWhatsAppE164.IsMissingAccountPhone(contCode, mobileNo) AndAlso VelratoWhatsAppE164.Normalize(SilaWhatsAppCenterPresenter.NormalizePhone(contCode, mobileNo)) <> request.RecipientE164 Then Throw New DBConcurrencyException("تغير رقم المستلم.")
     End Sub
 
     ''' <summary>
@@ -215,7 +215,7 @@ Friend NotInheritable Class SilaReportStudioDelivery
                 If sourceId <> runId.ToString("N") & ":" & account.ToString(CultureInfo.InvariantCulture) Then Return False
                 Artifact(c, tx, runId, actor, source)
                 Dim recipientRow = AccountRow(c, tx, account), contCode = Convert.ToString(recipientRow("ContCode")), mobileNo = Convert.ToString(recipientRow("MobileNo"))
-                If Not SilaWhatsAppE164.IsMissingAccountPhone(contCode, mobileNo) AndAlso SilaWhatsAppE164.Normalize(SilaWhatsAppCenterPresenter.NormalizePhone(contCode, mobileNo)) <> CStr(rows(0)("Recipient")) Then Return False
+                If Not VelratoWhatsAppE164.IsMissingAccountPhone(contCode, mobileNo) AndAlso VelratoWhatsAppE164.Normalize(SilaWhatsAppCenterPresenter.NormalizePhone(contCode, mobileNo)) <> CStr(rows(0)("Recipient")) Then Return False
                 tx.Commit()
                 Return True
             End Using

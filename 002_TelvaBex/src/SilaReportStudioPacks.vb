@@ -63,7 +63,7 @@ Friend NotInheritable Class SilaReportStudioPack
         ' A column with no probes is always kept. Each probe passes its first two entries to
         ' Exists, and the column is kept only if every probe passes.
         Return AllColumns.Where(Function(column) (amounts OrElse Not column.Amount) AndAlso
-            (column.Probes Is Nothing OrElse column.Probes.All(Function(probe) SilaReportStudioColumnProbe.Exists(ctx, probe(0), probe(1))))).ToList()
+            (column.Probes Is Nothing OrElse column.Probes.All(Function(probe) VelratoReportStudioColumnProbe.Exists(ctx, probe(0), probe(1))))).ToList()
     End Function
 
     ''' <summary>Produces the pack's own query; its parameters carry a per-pack prefix

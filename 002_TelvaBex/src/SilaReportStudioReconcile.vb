@@ -109,7 +109,7 @@ Friend NotInheritable Class SilaReportStudioReconcile
         Catch ex As OperationCanceledException
             Throw
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "ReportStudio.Reconcile", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "ReportStudio.Reconcile", "", Nothing)
             Return ""
         End Try
     End Function

@@ -29,16 +29,16 @@ Friend NotInheritable Class SilaReportStudioScope
                 If mainBranchId <= 0L Then Throw New UnauthorizedAccessException("تعذر تحديد الفرع الرئيسي.")
                 Dim unrestricted As Boolean = context.Actor = 0L OrElse context.ReportAllowed("ShowAllBranches")
                 ' Blank branch values are counted as the main branch.
-                Dim allowed = SilaBranchService.AllowedBranchIds(connection, transaction, context.Actor).
+                Dim allowed = VelratoBranchService.AllowedBranchIds(connection, transaction, context.Actor).
                     Select(Function(id) If(id > 0L, id, mainBranchId)).Where(Function(id) id > 0L).Distinct().ToList()
                 Dim condition As String
                 ' A selected branch is honored only if the user is unrestricted or it is in the
                 ' allowed list. Zero means every allowed branch.
                 If selected > 0L Then
                     condition = If(unrestricted OrElse allowed.Contains(selected),
-                        SilaBranchScope.ReportCondition(column, selected, mainBranchId), " AND 1=0 ")
+                        VelratoBranchScope.ReportCondition(column, selected, mainBranchId), " AND 1=0 ")
                 Else
-                    condition = If(unrestricted, "", SilaBranchScope.BuildDocumentCondition(column, mainBranchId, allowed, 0L))
+                    condition = If(unrestricted, "", VelratoBranchScope.BuildDocumentCondition(column, mainBranchId, allowed, 0L))
                 End If
                 transaction.Commit()
                 Return condition
@@ -212,7 +212,7 @@ Friend NotInheritable Class SilaReportAccountBalancesProvider
             ' project, and its message is shown as is.
             Return SilaReportProviderResult.Failed(SilaReportProviderState.Invalid, ex.Message)
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "ReportStudio.AccountBalances", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "ReportStudio.AccountBalances", "", Nothing)
             Return SilaReportProviderResult.Failed(SilaReportProviderState.Unavailable, "تعذر قراءة الرصيد الكامل من خدمة سيلا الأصلية.")
         End Try
     End Function

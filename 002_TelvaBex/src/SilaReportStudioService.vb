@@ -47,7 +47,7 @@ Friend NotInheritable Class SilaReportStudioService
         If Not capabilities.CanGenerateAi Then
             ' A quota refusal is raised as SilaAiQuotaException, so it stays distinct from a
             ' permission refusal.
-            If capabilities.ReasonCode = "quota" Then Throw New SilaAiQuotaException(capabilities.ReasonText, "studio_quota", Nothing)
+            If capabilities.ReasonCode = "quota" Then Throw New VelratoAiQuotaException(capabilities.ReasonText, "studio_quota", Nothing)
             Throw New UnauthorizedAccessException(capabilities.ReasonText)
         End If
         Return capabilities
@@ -81,7 +81,7 @@ Friend NotInheritable Class SilaReportStudioService
     Friend Shared Sub DemandAiLicensed(ByVal context As VelratoReportStudioContext)
         DemandCurrentAuthority(context)
         If Not SilaReportStudioAccess.IsSilaProduct() Then Throw New UnauthorizedAccessException("استوديو التقارير متاح في نظام سيلا.")
-        If Not context.ReportAllowed("BarSilaAi") OrElse Not SilaModuleAccessService.HasSilaAiLicence() Then
+        If Not context.ReportAllowed("BarSilaAi") OrElse Not VelratoModuleAccessService.HasSilaAiLicence() Then
             Throw New UnauthorizedAccessException("محرك التقارير يحتاج صلاحية وترخيص سيلا AI.")
         End If
     End Sub
@@ -139,8 +139,8 @@ Friend NotInheritable Class SilaReportStudioService
         Demand(context)
         Dim datasets As New JArray()
         Using EnterActor(context)
-            For Each provider In SilaReportDatasetRegistry.Catalog(context)
-                Dim entry = SilaReportDatasetRegistry.Find(provider.DatasetId)
+            For Each provider In VelratoReportDatasetRegistry.Catalog(context)
+                Dim entry = VelratoReportDatasetRegistry.Find(provider.DatasetId)
                 If entry IsNot Nothing AndAlso context.ReportAllowed(entry.ReportFlag) Then
                     datasets.Add(New JObject(
                         New JProperty("dataset_id", provider.DatasetId),
@@ -165,14 +165,14 @@ Friend NotInheritable Class SilaReportStudioService
         capabilities("design") = True
         capabilities("share") = SilaReportStudioRepository.IsAdministrator(context)
         capabilities("templates") = SilaReportStudioRepository.IsAdministrator(context)
-        Dim freeQuery = SilaReportStudioFreeQuery.Available(context)
+        Dim freeQuery = VelratoReportStudioFreeQuery.Available(context)
         Dim templates As JArray
         Try
             templates = VelratoReportStudioTemplates.Catalog(context)
         Catch ex As UnauthorizedAccessException
             Throw
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "ReportStudio.TemplatesCatalog", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "ReportStudio.TemplatesCatalog", "", Nothing)
             templates = New JArray()
         End Try
         Dim payload = New JObject(
@@ -181,7 +181,7 @@ Friend NotInheritable Class SilaReportStudioService
             New JProperty("free_query", New JObject(
                 New JProperty("available", freeQuery),
                 New JProperty("note", If(freeQuery, "الاستعلام الحر متاح لمدير النظام الأصلي على هذا الجهاز حين يعجز كل مصدر وتقرير أصلي؛ نتيجته ليست تقرير سيلا رسميًا.", "الاستعلام الحر متاح لمدير النظام الأصلي على جهاز سيلا فقط.")))),
-            New JProperty("reports", SilaReportStudioCatalog.Entries(context)),
+            New JProperty("reports", VelratoReportStudioCatalog.Entries(context)),
             New JProperty("templates", templates),
             New JProperty("sharing", If(SilaReportStudioRepository.IsAdministrator(context),
                                        SilaReportStudioRepository.Execute(context, "sharing", New JObject(), Nothing),
@@ -231,9 +231,9 @@ Friend NotInheritable Class SilaReportStudioService
         ' Each source kind returns early here. Anything other than catalog, analysis or query
         ' is looked up as a registered dataset.
         If parsed.Definition.SourceKind = "catalog" Then
-            Dim catalogEntry = SilaReportStudioCatalog.Entry(context, parsed.Definition.SourceKey)
+            Dim catalogEntry = VelratoReportStudioCatalog.Entry(context, parsed.Definition.SourceKey)
             Dim catalogErrors As New List(Of String)()
-            If Not SilaReportStudio.Validate(parsed.Definition, SilaReportStudioCatalog.Metadata(catalogEntry), catalogErrors) Then
+            If Not SilaReportStudio.Validate(parsed.Definition, VelratoReportStudioCatalog.Metadata(catalogEntry), catalogErrors) Then
                 Throw New ArgumentException(String.Join(" | ", catalogErrors))
             End If
             Return parsed.Definition
@@ -244,10 +244,10 @@ Friend NotInheritable Class SilaReportStudioService
         End If
         If parsed.Definition.SourceKind = "query" Then
             ' الاستعلام الحر حصرًا لمن أُتيح له، ونتيجته لا تُعتمد كتقرير سيلا رسمي.
-            If Not SilaReportStudioFreeQuery.Available(context) Then Throw New UnauthorizedAccessException("الاستعلام الحر متاح لمدير النظام الأصلي فقط على جهاز سيلا.")
+            If Not VelratoReportStudioFreeQuery.Available(context) Then Throw New UnauthorizedAccessException("الاستعلام الحر متاح لمدير النظام الأصلي فقط على جهاز سيلا.")
             Return parsed.Definition
         End If
-        Dim provider = SilaReportDatasetRegistry.Find(parsed.Definition.SourceKey)
+        Dim provider = VelratoReportDatasetRegistry.Find(parsed.Definition.SourceKey)
         If provider Is Nothing OrElse Not context.ReportAllowed(provider.ReportFlag) Then Throw New UnauthorizedAccessException("المصدر غير متاح بصلاحياتك الحالية.")
         ' Year checks run before the provider is described, so a web or single-year request
         ' fails early.
@@ -337,7 +337,7 @@ Friend NotInheritable Class SilaReportStudioService
             ' the cached system block match.
             If _studioSystemBlockA IsNot Nothing Then Return _studioSystemBlockA
             Dim blockA = New StringBuilder()
-            blockA.AppendLine(SilaAiEngine.Knowledge("SILA_AI_PERSONA.md"))
+            blockA.AppendLine(VelratoAiEngine.Knowledge("SILA_AI_PERSONA.md"))
             blockA.AppendLine()
             blockA.AppendLine("## دورك في استوديو التقارير")
             blockA.AppendLine("تصمم تعريف تقرير واحد لكل طلب، وتكمل طلبات المتابعة على التعريف الحالي؛ لا تكلم المستخدم نصًا خارج JSON.")
@@ -365,7 +365,7 @@ Friend NotInheritable Class SilaReportStudioService
             blockF.AppendLine()
             blockF.AppendLine(FreeQueryRules())
             blockF.AppendLine()
-            blockF.AppendLine(SilaAiEngine.Knowledge("SILA_AI_DATABASE.md"))
+            blockF.AppendLine(VelratoAiEngine.Knowledge("SILA_AI_DATABASE.md"))
             _studioSystemBlockFreeQuery = blockF.ToString().Trim()
             Return _studioSystemBlockFreeQuery
         End SyncLock
@@ -486,7 +486,7 @@ Friend NotInheritable Class SilaReportStudioService
                 New JProperty("cache_control", New JObject(New JProperty("type", "ephemeral")))))
         Dim cleanHistory = NormalizeHistory(history)
         Dim envelope As New JObject(
-            New JProperty("current_definition", SilaReportStudioEntityResolution.MaskCurrent(current)),
+            New JProperty("current_definition", VelratoReportStudioEntityResolution.MaskCurrent(current)),
             New JProperty("request", prompt))
         ' History is added only when something survives normalisation.
         If cleanHistory.Count > 0 Then envelope("history") = cleanHistory
@@ -526,7 +526,7 @@ Friend NotInheritable Class SilaReportStudioService
                 ' الحصة تُفحص قبل أي طلب خارجي.
                 Dim gate = SilaAiQuotaService.EvaluateExecution("", logContext, prompt)
                 If gate Is Nothing OrElse Not gate.CanExecute OrElse gate.IsBlocked OrElse gate.IsAiDisabled Then
-                    Throw New SilaAiQuotaException(If(gate Is Nothing, "تعذر التحقق من الحصة.", gate.MessageText), "studio_quota", Nothing)
+                    Throw New VelratoAiQuotaException(If(gate Is Nothing, "تعذر التحقق من الحصة.", gate.MessageText), "studio_quota", Nothing)
                 End If
                 clientId = gate.ClientID
                 liteOnly = gate.IsLiteOnly
@@ -559,7 +559,7 @@ Friend NotInheritable Class SilaReportStudioService
                 ' accepted go round again.
                 If Not response.Succeeded Then
                     Dim failureCode = If(response.ErrorCode, "")
-                    Throw New InvalidOperationException(If(failureCode.StartsWith("budget_", StringComparison.Ordinal), SilaAiEngine.BudgetText(failureCode, response.ResetUtc), SilaAiEngine.FailureText(response)))
+                    Throw New InvalidOperationException(If(failureCode.StartsWith("budget_", StringComparison.Ordinal), VelratoAiEngine.BudgetText(failureCode, response.ResetUtc), VelratoAiEngine.FailureText(response)))
                 End If
                 ' An oversized reply fails outright rather than being retried.
                 If response.Text.Length > 64000 Then Throw New InvalidOperationException("تعريف النموذج أكبر من المسموح.")
@@ -601,7 +601,7 @@ Friend NotInheritable Class SilaReportStudioService
                         Try
                             ' حل أسماء الكيانات قد يُرجع عرض اختيار للمستخدم؛
                             ' وإلا يُتحقق من التعريف كالمعتاد.
-                            Dim resolved = SilaReportStudioEntityResolution.Resolve(context, prompt, current, candidate)
+                            Dim resolved = VelratoReportStudioEntityResolution.Resolve(context, prompt, current, candidate)
                             ' A non-null result from entity resolution is returned as is,
                             ' without Validate.
                             If resolved IsNot Nothing Then Return resolved
@@ -633,7 +633,7 @@ Friend NotInheritable Class SilaReportStudioService
                     New JProperty("content", "تعذر اعتماد الرد: " & rejectionReason & ". أعد JSON واحدًا صحيحًا بالشكل المطلوب فقط، وصحّح هذا الخطأ دون تغيير بقية التعريف.")))
                 attempt += 1
             Loop
-            If lastFault IsNot Nothing Then SilaFailureDiagnostics.Capture(lastFault, "ReportStudio.Generate", "", Nothing)
+            If lastFault IsNot Nothing Then VelratoFailureDiagnostics.Capture(lastFault, "ReportStudio.Generate", "", Nothing)
             Throw New InvalidOperationException("لم أتمكن من تجهيز هذا التقرير. اكتب الطلب بصيغة أبسط أو اختر تقريرًا من «أفكار للتقارير».")
         End Using
     End Function

@@ -56,7 +56,7 @@ Friend NotInheritable Class SilaReportStudioWorker
             Try
                 token.ThrowIfCancellationRequested()
                 Using SilaReportStudioService.EnterActor(context)
-                    source.SetResult(SilaReportStudioRenderer.Render(context, definition, run))
+                    source.SetResult(VelratoReportStudioRenderer.Render(context, definition, run))
                 End Using
             Catch ex As Exception
                 source.SetException(ex)
@@ -86,7 +86,7 @@ Friend NotInheritable Class SilaReportStudioWorker
         Catch ex As Exception
             ' A failed claim leaves nothing to mark as failed, so it is only logged and reported
             ' as idle.
-            SilaFailureDiagnostics.Capture(ex, "ReportStudio.Worker.Claim", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "ReportStudio.Worker.Claim", "", Nothing)
             Return False
         End Try
         ' The row is read after its connection closes. This works because the DataTable holds its
@@ -109,7 +109,7 @@ Friend NotInheritable Class SilaReportStudioWorker
             Case "catalog" : result = SilaReportStudioService.Catalog(context)
             Case "generate" : result = Await SilaReportStudioService.GenerateAsync(context, CStr(payload("prompt")), TryCast(payload("definition"), JObject), token, TryCast(payload("dialogue"), JObject), requestID, TryCast(payload("history"), JArray)).ConfigureAwait(False)
             Case "analyze"
-                Dim analyst = Await SilaReportStudioAnalyst.AskAsync(context, CStr(payload("prompt")), TryCast(payload("definition"), JObject), TryCast(payload("history"), JArray), Nothing, token).ConfigureAwait(False)
+                Dim analyst = Await VelratoReportStudioAnalyst.AskAsync(context, CStr(payload("prompt")), TryCast(payload("definition"), JObject), TryCast(payload("history"), JArray), Nothing, token).ConfigureAwait(False)
                 result = New JObject(New JProperty("kind", analyst.Kind), New JProperty("message", If(analyst.Message, "")), New JProperty("choices", If(analyst.Choices, New JArray())), New JProperty("suggestions", If(analyst.Suggestions, New JArray())))
                 If analyst.Kind = "result" AndAlso analyst.Definition IsNot Nothing AndAlso analyst.Run IsNot Nothing AndAlso analyst.Run.Ok Then
                     Dim rendered = Await RenderAsync(context, analyst.Definition, analyst.Run, token).ConfigureAwait(False)
@@ -197,7 +197,7 @@ Friend NotInheritable Class SilaReportStudioWorker
                     "@request", requestID, "@lease", leaseToken, "@result", result.ToString(Newtonsoft.Json.Formatting.None), "@authority", SilaAiArtifactAuthority.ToMetadata(artifacts).ToString(Newtonsoft.Json.Formatting.None))
             End Using
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "ReportStudio.Worker", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "ReportStudio.Worker", "", Nothing)
             ' The order of checks decides the code. SQL errors 51433, 51411 and 51410 map to
             ' DENIED, CONFLICT and INVALID_DEFINITION. Any ArgumentException subtype also counts
             ' as INVALID_DEFINITION. Anything unmatched becomes REPORT_FAILED.
@@ -214,7 +214,7 @@ Friend NotInheritable Class SilaReportStudioWorker
                     VelratoStoreRepository.Exec(connection, Nothing, "EXEC sila_web.report_studio_fail @RequestID=@request,@LeaseToken=@lease,@Code=@code,@Message=@message", "@request", requestID, "@lease", leaseToken, "@code", code, "@message", message)
                 End Using
             Catch failure As Exception
-                SilaFailureDiagnostics.Capture(failure, "ReportStudio.Worker.Fail", "", Nothing)
+                VelratoFailureDiagnostics.Capture(failure, "ReportStudio.Worker.Fail", "", Nothing)
             End Try
         End Try
         ' True means a request was claimed, whether it succeeded or failed.

@@ -21,7 +21,7 @@ Partial Public Module SilaReportWizardService
                 Dim refItem As VelratoEntityRef = SilaItemResolver.LookupById(valueId)
                 If refItem IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(refItem.Name) Then Return refItem.Name
             Case "cost_center"
-                Dim refCostCenter As VelratoEntityRef = SilaCostCenterResolver.LookupById(valueId, logContext)
+                Dim refCostCenter As VelratoEntityRef = VelratoCostCenterResolver.LookupById(valueId, logContext)
                 If refCostCenter IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(refCostCenter.Name) Then Return refCostCenter.Name
         End Select
 
@@ -52,8 +52,8 @@ Partial Public Module SilaReportWizardService
         If patchedConfirmation IsNot Nothing Then Return patchedConfirmation
 
         Dim confirmButtons As New List(Of Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton())
-        confirmButtons.Add(New Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton() {SilaTelegramInlinePicker.BuildCallbackButton(U("✅ تنفيذ التقرير"), BuildCallback(pending.SessionId, "run", "0"), logContext)})
-        confirmButtons.Add(New Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton() {SilaTelegramInlinePicker.BuildCallbackButton(U("✍️ تعديل الصيغة يدويًا"), BuildCallback(pending.SessionId, "p", "manual"), logContext), SilaTelegramInlinePicker.BuildCallbackButton(U("❌ إلغاء"), BuildCallback(pending.SessionId, "x", "0"), logContext)})
+        confirmButtons.Add(New Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton() {VelratoTelegramInlinePicker.BuildCallbackButton(U("✅ تنفيذ التقرير"), BuildCallback(pending.SessionId, "run", "0"), logContext)})
+        confirmButtons.Add(New Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton() {VelratoTelegramInlinePicker.BuildCallbackButton(U("✍️ تعديل الصيغة يدويًا"), BuildCallback(pending.SessionId, "p", "manual"), logContext), VelratoTelegramInlinePicker.BuildCallbackButton(U("❌ إلغاء"), BuildCallback(pending.SessionId, "x", "0"), logContext)})
 
         Return SilaProcessResult.CreateNeedUserPick(
             U("✅ تم تجهيز البلاغ") & Environment.NewLine &

@@ -154,7 +154,7 @@ Partial Public NotInheritable Class SilaReportWizardService
             Dim [option] As SilaReportWizardOption = FindOption(draft.CategoryKey, optionKey)
             If [option] Is Nothing Then Continue For
 
-            currentRow.Add(SilaTelegramInlinePicker.BuildCallbackButton(GetWizardOptionDisplayLabel([option].OptionKey, [option].Label), BuildCallback(session.SessionId, "o", [option].OptionKey), logContext))
+            currentRow.Add(VelratoTelegramInlinePicker.BuildCallbackButton(GetWizardOptionDisplayLabel([option].OptionKey, [option].Label), BuildCallback(session.SessionId, "o", [option].OptionKey), logContext))
             If currentRow.Count >= 2 Then
                 optionRows.Add(currentRow.ToArray())
                 currentRow = New List(Of InlineKeyboardButton)()
@@ -166,7 +166,7 @@ Partial Public NotInheritable Class SilaReportWizardService
         End If
 
         optionRows.Add({
-            SilaTelegramInlinePicker.BuildCallbackButton(U(""), BuildCallback(session.SessionId, "x", "0"), logContext)
+            VelratoTelegramInlinePicker.BuildCallbackButton(U(""), BuildCallback(session.SessionId, "x", "0"), logContext)
         })
 
         Return SilaProcessResult.CreateNeedUserPick(BuildCleanOptionPrompt(draft.CategoryKey), New InlineKeyboardMarkup(optionRows), session)

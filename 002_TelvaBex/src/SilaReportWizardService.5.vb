@@ -11,19 +11,19 @@ Partial Public NotInheritable Class SilaReportWizardService
         ' استخدام الأسماء العربية للفترات كنصوص عرض فقط، مع تمرير مفاتيح إنجليزية داخل callback_data.
         Dim periodRows As New List(Of Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton())()
         periodRows.Add(New Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton(U("يومي"), BuildCallback(pending.SessionId, "p", "today"), logContext),
-            SilaTelegramInlinePicker.BuildCallbackButton(U("امس"), BuildCallback(pending.SessionId, "p", "yesterday"), logContext)})
+            VelratoTelegramInlinePicker.BuildCallbackButton(U("يومي"), BuildCallback(pending.SessionId, "p", "today"), logContext),
+            VelratoTelegramInlinePicker.BuildCallbackButton(U("امس"), BuildCallback(pending.SessionId, "p", "yesterday"), logContext)})
         periodRows.Add(New Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton(U("هذا الاسبوع"), BuildCallback(pending.SessionId, "p", "thisweek"), logContext),
-            SilaTelegramInlinePicker.BuildCallbackButton(U("هذا الشهر"), BuildCallback(pending.SessionId, "p", "thismonth"), logContext)})
+            VelratoTelegramInlinePicker.BuildCallbackButton(U("هذا الاسبوع"), BuildCallback(pending.SessionId, "p", "thisweek"), logContext),
+            VelratoTelegramInlinePicker.BuildCallbackButton(U("هذا الشهر"), BuildCallback(pending.SessionId, "p", "thismonth"), logContext)})
         periodRows.Add(New Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton(U("الشهر الماضي"), BuildCallback(pending.SessionId, "p", "lastmonth"), logContext),
-            SilaTelegramInlinePicker.BuildCallbackButton(U("هذه السنة"), BuildCallback(pending.SessionId, "p", "thisyear"), logContext)})
+            VelratoTelegramInlinePicker.BuildCallbackButton(U("الشهر الماضي"), BuildCallback(pending.SessionId, "p", "lastmonth"), logContext),
+            VelratoTelegramInlinePicker.BuildCallbackButton(U("هذه السنة"), BuildCallback(pending.SessionId, "p", "thisyear"), logContext)})
         periodRows.Add(New Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton(U("الكل"), BuildCallback(pending.SessionId, "p", "all"), logContext),
-            SilaTelegramInlinePicker.BuildCallbackButton(U("مخصص"), BuildCallback(pending.SessionId, "p", "manual"), logContext)})
+            VelratoTelegramInlinePicker.BuildCallbackButton(U("الكل"), BuildCallback(pending.SessionId, "p", "all"), logContext),
+            VelratoTelegramInlinePicker.BuildCallbackButton(U("مخصص"), BuildCallback(pending.SessionId, "p", "manual"), logContext)})
         periodRows.Add(New Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton(U("إلغاء"), BuildCallback(pending.SessionId, "x", "0"), logContext)})
+            VelratoTelegramInlinePicker.BuildCallbackButton(U("إلغاء"), BuildCallback(pending.SessionId, "x", "0"), logContext)})
 
         Dim periodMarkup As New Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup(periodRows)
         Return SilaProcessResult.CreateNeedUserPick(
@@ -40,14 +40,14 @@ Partial Public NotInheritable Class SilaReportWizardService
 
         Dim promptRows As New List(Of Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton())()
         promptRows.Add(New Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton(U("فلاتر أخرى"), BuildCallback(pending.SessionId, "f", "manual"), logContext)})
+            VelratoTelegramInlinePicker.BuildCallbackButton(U("فلاتر أخرى"), BuildCallback(pending.SessionId, "f", "manual"), logContext)})
         If Not slot.Required Then
             promptRows.Add(New Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton() {
-                SilaTelegramInlinePicker.BuildCallbackButton(U("الكل"), BuildCallback(pending.SessionId, "f", "all"), logContext),
-                SilaTelegramInlinePicker.BuildCallbackButton(U("تخطي"), BuildCallback(pending.SessionId, "f", "skip"), logContext)})
+                VelratoTelegramInlinePicker.BuildCallbackButton(U("الكل"), BuildCallback(pending.SessionId, "f", "all"), logContext),
+                VelratoTelegramInlinePicker.BuildCallbackButton(U("تخطي"), BuildCallback(pending.SessionId, "f", "skip"), logContext)})
         End If
         promptRows.Add(New Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton(U("إلغاء"), BuildCallback(pending.SessionId, "x", "0"), logContext)})
+            VelratoTelegramInlinePicker.BuildCallbackButton(U("إلغاء"), BuildCallback(pending.SessionId, "x", "0"), logContext)})
 
         Dim hintText As String = If(slot.Required, U("الحقل مطلوب لهذا التقرير"), U("يمكنك اختيار كل القيم أو تخطي هذا الحقل"))
         Return SilaProcessResult.CreateNeedUserPick(
@@ -63,10 +63,10 @@ Partial Public NotInheritable Class SilaReportWizardService
 
         Dim confirmRows As New List(Of Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton())()
         confirmRows.Add(New Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton(U("تشغيل التقرير"), BuildCallback(pending.SessionId, "run", "0"), logContext)})
+            VelratoTelegramInlinePicker.BuildCallbackButton(U("تشغيل التقرير"), BuildCallback(pending.SessionId, "run", "0"), logContext)})
         confirmRows.Add(New Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton(U("تغيير الفترة"), BuildCallback(pending.SessionId, "p", "manual"), logContext),
-            SilaTelegramInlinePicker.BuildCallbackButton(U("إلغاء"), BuildCallback(pending.SessionId, "x", "0"), logContext)})
+            VelratoTelegramInlinePicker.BuildCallbackButton(U("تغيير الفترة"), BuildCallback(pending.SessionId, "p", "manual"), logContext),
+            VelratoTelegramInlinePicker.BuildCallbackButton(U("إلغاء"), BuildCallback(pending.SessionId, "x", "0"), logContext)})
 
         Dim summary As String = U("جاهز لتشغيل التقرير") & Environment.NewLine &
             U("التقرير:") & " " & draft.OptionLabel & Environment.NewLine &

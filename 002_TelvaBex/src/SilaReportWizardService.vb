@@ -210,12 +210,12 @@ Partial Public NotInheritable Class SilaReportWizardService
         Dim rows As New List(Of InlineKeyboardButton())()
         For Each item In options
             rows.Add(New InlineKeyboardButton() {
-                SilaTelegramInlinePicker.BuildCallbackButton(GetWizardOptionDisplayLabel(item.OptionKey, item.Label), BuildCallback(session.SessionId, "o", item.OptionKey), logContext)
+                VelratoTelegramInlinePicker.BuildCallbackButton(GetWizardOptionDisplayLabel(item.OptionKey, item.Label), BuildCallback(session.SessionId, "o", item.OptionKey), logContext)
             })
         Next
 
         rows.Add(New InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton("✖️ إلغاء", BuildCallback(session.SessionId, "x", "0"), logContext)
+            VelratoTelegramInlinePicker.BuildCallbackButton("✖️ إلغاء", BuildCallback(session.SessionId, "x", "0"), logContext)
         })
 
         Return SilaProcessResult.CreateNeedUserPick(BuildCleanOptionPrompt(draft.CategoryKey), New InlineKeyboardMarkup(rows), session)
@@ -253,23 +253,23 @@ Partial Public NotInheritable Class SilaReportWizardService
 
         Dim rows As New List(Of InlineKeyboardButton())()
         rows.Add(New InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton("📅 اليوم", BuildCallback(pending.SessionId, "p", "today"), logContext),
-            SilaTelegramInlinePicker.BuildCallbackButton("أمس", BuildCallback(pending.SessionId, "p", "yesterday"), logContext)
+            VelratoTelegramInlinePicker.BuildCallbackButton("📅 اليوم", BuildCallback(pending.SessionId, "p", "today"), logContext),
+            VelratoTelegramInlinePicker.BuildCallbackButton("أمس", BuildCallback(pending.SessionId, "p", "yesterday"), logContext)
         })
         rows.Add(New InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton("هذا الأسبوع", BuildCallback(pending.SessionId, "p", "thisweek"), logContext),
-            SilaTelegramInlinePicker.BuildCallbackButton("هذا الشهر", BuildCallback(pending.SessionId, "p", "thismonth"), logContext)
+            VelratoTelegramInlinePicker.BuildCallbackButton("هذا الأسبوع", BuildCallback(pending.SessionId, "p", "thisweek"), logContext),
+            VelratoTelegramInlinePicker.BuildCallbackButton("هذا الشهر", BuildCallback(pending.SessionId, "p", "thismonth"), logContext)
         })
         rows.Add(New InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton("⬅️ الشهر الماضي", BuildCallback(pending.SessionId, "p", "lastmonth"), logContext),
-            SilaTelegramInlinePicker.BuildCallbackButton("📚 هذه السنة", BuildCallback(pending.SessionId, "p", "thisyear"), logContext)
+            VelratoTelegramInlinePicker.BuildCallbackButton("⬅️ الشهر الماضي", BuildCallback(pending.SessionId, "p", "lastmonth"), logContext),
+            VelratoTelegramInlinePicker.BuildCallbackButton("📚 هذه السنة", BuildCallback(pending.SessionId, "p", "thisyear"), logContext)
         })
         rows.Add(New InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton("♾️ كل الفترات", BuildCallback(pending.SessionId, "p", "all"), logContext),
-            SilaTelegramInlinePicker.BuildCallbackButton("✏️ مدة يدوية", BuildCallback(pending.SessionId, "p", "manual"), logContext)
+            VelratoTelegramInlinePicker.BuildCallbackButton("♾️ كل الفترات", BuildCallback(pending.SessionId, "p", "all"), logContext),
+            VelratoTelegramInlinePicker.BuildCallbackButton("✏️ مدة يدوية", BuildCallback(pending.SessionId, "p", "manual"), logContext)
         })
         rows.Add(New InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton("✖️ إلغاء", BuildCallback(pending.SessionId, "x", "0"), logContext)
+            VelratoTelegramInlinePicker.BuildCallbackButton("✖️ إلغاء", BuildCallback(pending.SessionId, "x", "0"), logContext)
         })
 
         Return SilaProcessResult.CreateNeedUserPick("🗓️ اختر الفترة:" & Environment.NewLine & "💁 التقرير المختار:" & " " & draft.OptionLabel, New InlineKeyboardMarkup(rows), pending)
@@ -325,18 +325,18 @@ Partial Public NotInheritable Class SilaReportWizardService
 
         Dim rows As New List(Of InlineKeyboardButton())()
         rows.Add(New InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton("✏️ كتابة يدوي", BuildCallback(pending.SessionId, "f", "manual"), logContext)
+            VelratoTelegramInlinePicker.BuildCallbackButton("✏️ كتابة يدوي", BuildCallback(pending.SessionId, "f", "manual"), logContext)
         })
 
         If Not nextSlot.Required Then
             rows.Add(New InlineKeyboardButton() {
-                SilaTelegramInlinePicker.BuildCallbackButton("➡️ تخطي", BuildCallback(pending.SessionId, "f", "skip"), logContext),
-                SilaTelegramInlinePicker.BuildCallbackButton("الكل", BuildCallback(pending.SessionId, "f", "all"), logContext)
+                VelratoTelegramInlinePicker.BuildCallbackButton("➡️ تخطي", BuildCallback(pending.SessionId, "f", "skip"), logContext),
+                VelratoTelegramInlinePicker.BuildCallbackButton("الكل", BuildCallback(pending.SessionId, "f", "all"), logContext)
             })
         End If
 
         rows.Add(New InlineKeyboardButton() {
-            SilaTelegramInlinePicker.BuildCallbackButton("✖️ إلغاء", BuildCallback(pending.SessionId, "x", "0"), logContext)
+            VelratoTelegramInlinePicker.BuildCallbackButton("✖️ إلغاء", BuildCallback(pending.SessionId, "x", "0"), logContext)
         })
 
         Return SilaProcessResult.CreateNeedUserPick(nextSlot.PromptText, New InlineKeyboardMarkup(rows), pending)
@@ -431,7 +431,7 @@ Partial Public NotInheritable Class SilaReportWizardService
                 resolution = SilaItemResolver.Resolve(New VelratoEntityRef("item") With {.Text = value}, logContext)
 
             Case "cost_center"
-                resolution = SilaCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = value}, logContext)
+                resolution = VelratoCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = value}, logContext)
 
             Case "mandob"
                 resolution = SilaTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = value}, "account", logContext)

@@ -90,7 +90,7 @@ Public NotInheritable Class SilaResidentServiceHost
         End If
         StopTakeoverTimer()
         companyActive = True
-        SilaStoreWorker.Start(OBJ.SQLconn.ConnectionString)
+        VelratoStoreWorker.Start(OBJ.SQLconn.ConnectionString)
         SilaWebWorker.Start(OBJ.SQLconn.ConnectionString)
         If SilaHeadlessCompanyHost.IsHeadless Then SilaBranchInboxHost.StartService(OBJ.SQLconn.ConnectionString)
         If SilaHeadlessCompanyHost.IsHeadless Then SilaBranchMailboxPump.StartService(OBJ.SQLconn.ConnectionString)
@@ -121,7 +121,7 @@ Public NotInheritable Class SilaResidentServiceHost
     Public Shared Sub StopCompanyServices()
         StopTakeoverTimer()
         ReleaseDesktopClaim()
-        SilaStoreWorker.Stop()
+        VelratoStoreWorker.Stop()
         SilaWebWorker.Stop()
         SilaBranchInboxHost.StopService()
         SilaBranchMailboxPump.StopService()
@@ -207,7 +207,7 @@ Public NotInheritable Class SilaResidentServiceHost
         Try
             Dim detail = SilaMainDevicePowerPolicy.DisableSleep()
             powerAppliedDesktop = True
-            SilaServicePaths.WriteLog("service", "POWER_SLEEP_DISABLED tray" & If(detail.Length = 0, String.Empty, " " & detail))
+            VelratoServicePaths.WriteLog("service", "POWER_SLEEP_DISABLED tray" & If(detail.Length = 0, String.Empty, " " & detail))
         Catch
         End Try
     End Sub
@@ -220,7 +220,7 @@ Public NotInheritable Class SilaResidentServiceHost
             ' power policy to it; restoring here races the service's write.
             If ServiceRunsHere() Then Return
             SilaMainDevicePowerPolicy.RestoreSleep()
-            SilaServicePaths.WriteLog("service", "POWER_SLEEP_RESTORED tray")
+            VelratoServicePaths.WriteLog("service", "POWER_SLEEP_RESTORED tray")
         Catch
         End Try
     End Sub

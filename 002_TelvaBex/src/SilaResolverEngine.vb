@@ -123,7 +123,7 @@ Public NotInheritable Class SilaResolverEngine
             ' later pass, ResolveCostCenter and ResolveDocumentType treat a numeric id filter as
             ' already settled, so the pick is not matched by name again.
             Case "cost_center", "tree_cost"
-                selectedEntity = SilaCostCenterResolver.LookupById(entityId, logContext)
+                selectedEntity = VelratoCostCenterResolver.LookupById(entityId, logContext)
                 If selectedEntity IsNot Nothing Then
                     plan.Entities.CostCenter = selectedEntity
                     SetOrAddFilter(plan, "tree_cost_id", "=", entityId.ToString(CultureInfo.InvariantCulture))
@@ -134,7 +134,7 @@ Public NotInheritable Class SilaResolverEngine
             ' Document type has no entity slot, so these two filters are the only record of the
             ' user's choice.
             Case "document_type", "sheet"
-                selectedEntity = SilaSheetResolver.LookupById(entityId, logContext)
+                selectedEntity = VelratoSheetResolver.LookupById(entityId, logContext)
                 If selectedEntity IsNot Nothing Then
                     SetOrAddFilter(plan, "document_type", "=", entityId.ToString(CultureInfo.InvariantCulture))
                     SetOrAddFilter(plan, "document_type_name", "=", selectedEntity.Name)
@@ -182,7 +182,7 @@ Public NotInheritable Class SilaResolverEngine
             Exit Sub
         End If
 
-        Dim costCenterResolution = SilaCostCenterResolver.Resolve(plan.Entities.CostCenter, logContext)
+        Dim costCenterResolution = VelratoCostCenterResolver.Resolve(plan.Entities.CostCenter, logContext)
         If costCenterResolution.IsResolved Then
             plan.Entities.CostCenter = costCenterResolution.ResolvedEntity
             SetOrAddFilter(plan, "tree_cost_id", "=", costCenterResolution.ResolvedEntity.Id.Value.ToString(CultureInfo.InvariantCulture))
@@ -401,7 +401,7 @@ Public NotInheritable Class SilaResolverEngine
         Else
             receiptBookTypeValue = SilaSqlFilterBuilder.GetFilterValue(plan, "invoice_document_kind")
         End If
-        Dim resolution = If(SilaBusinessRules.IsReceiptsPlan(plan), SilaSheetResolver.ResolveReceiptBookType(receiptBookTypeValue, If(plan.UserText, ""), logContext), SilaSheetResolver.ResolveInvoiceDocumentKind(receiptBookTypeValue, If(plan.UserText, ""), logContext))
+        Dim resolution = If(SilaBusinessRules.IsReceiptsPlan(plan), VelratoSheetResolver.ResolveReceiptBookType(receiptBookTypeValue, If(plan.UserText, ""), logContext), VelratoSheetResolver.ResolveInvoiceDocumentKind(receiptBookTypeValue, If(plan.UserText, ""), logContext))
         If resolution IsNot Nothing AndAlso resolution.IsResolved Then
             SetOrAddFilter(plan, "document_type", "=", resolution.ResolvedEntity.Id.Value.ToString(CultureInfo.InvariantCulture))
             SetOrAddFilter(plan, "document_type_name", "=", resolution.ResolvedEntity.Name)
@@ -472,7 +472,7 @@ Public NotInheritable Class SilaResolverEngine
         If String.Equals(If(plan.Measure, ""), "account_statement_with_items", StringComparison.OrdinalIgnoreCase) Then Return False
         If String.Equals(If(plan.QueryShape, ""), "statement", StringComparison.OrdinalIgnoreCase) Then Return False
 
-        Return SilaCanonicalTerms.ContainsAny(userText, {"تقرير", "حسابات", "أرصدة", "ارصدة", "كشف أرصدة", "كشف ارصدة"})
+        Return VelratoCanonicalTerms.ContainsAny(userText, {"تقرير", "حسابات", "أرصدة", "ارصدة", "كشف أرصدة", "كشف ارصدة"})
     End Function
 
     ''' <summary>
@@ -490,7 +490,7 @@ Public NotInheritable Class SilaResolverEngine
         Dim userText = If(plan.UserText, "")
         If Not IsAccountBalanceReportLikeRequest(plan) Then Return ""
 
-        Return SilaCanonicalTerms.ExtractTextAfterKeywords(userText, {"أرصدة حساب", "ارصدة حساب", "تقرير حساب", "الحساب", "حساب"})
+        Return VelratoCanonicalTerms.ExtractTextAfterKeywords(userText, {"أرصدة حساب", "ارصدة حساب", "تقرير حساب", "الحساب", "حساب"})
     End Function
 
     ''' <summary>
@@ -593,7 +593,7 @@ ORDER BY LTRIM(RTRIM(TreeName_3))"
             Dim normalizedName = NormalizeAccountGroupSearchText(originalName)
             If normalizedName = "" Then Continue For
 
-            Dim score = SilaCanonicalTerms.SimilarityScore(normalizedNeedle, normalizedName)
+            Dim score = VelratoCanonicalTerms.SimilarityScore(normalizedNeedle, normalizedName)
             Dim isExact = String.Equals(normalizedNeedle, normalizedName, StringComparison.OrdinalIgnoreCase)
             If isExact Then score = 1D
 
@@ -622,17 +622,17 @@ ORDER BY LTRIM(RTRIM(TreeName_3))"
     ''' words normalises to empty.
     ''' </summary>
     Private Shared Function NormalizeAccountGroupSearchText(value As String) As String
-        Dim normalized = (SilaCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant())
+        Dim normalized = (VelratoCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant())
         If normalized = "" Then Return ""
 
         Dim removableWords As String() = {"تقرير", "حساب", "حسابات", "رصيد", "ارصده", "ارصدة", "كشف", "قائمه", "قائمة"}
         For Each word In removableWords
             normalized = " " & normalized & " "
-            normalized = normalized.Replace(" " & SilaCanonicalTerms.NormalizeArabic(word).ToLowerInvariant() & " ", " ")
+            normalized = normalized.Replace(" " & VelratoCanonicalTerms.NormalizeArabic(word).ToLowerInvariant() & " ", " ")
             normalized = normalized.Trim()
         Next
 
-        Return SilaCanonicalTerms.CompactSingleLine(normalized).ToLowerInvariant()
+        Return VelratoCanonicalTerms.CompactSingleLine(normalized).ToLowerInvariant()
     End Function
 
     ''' <summary>
@@ -640,7 +640,7 @@ ORDER BY LTRIM(RTRIM(TreeName_3))"
     ''' 20.
     ''' </summary>
     Private Shared Function BuildAccountGroupSuggestionMessage(accountText As String, suggestions As List(Of AccountGroupScopeCandidate)) As String
-        Dim cleanText = SilaCanonicalTerms.CompactSingleLine(accountText)
+        Dim cleanText = VelratoCanonicalTerms.CompactSingleLine(accountText)
         Dim lines As New List(Of String)
         lines.Add("لم أجد حسابًا مطابقًا لـ «" & cleanText & "». هل تقصد أحد هذه التصنيفات؟")
 

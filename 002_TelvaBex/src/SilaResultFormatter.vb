@@ -270,7 +270,7 @@ Public NotInheritable Class SilaResultFormatter
                 Case "out_of_stock_items"
                     Return A("2KfZhNij2LXZhtin2YEg2KfZhNmG2KfZgdiv2Kkg2YXZhiDYp9mE2YXYrtiy2YY=")
                 Case "item_profitability"
-                    If SilaCanonicalTerms.ContainsAny(SilaCanonicalTerms.NormalizeArabic(plan.UserText & "").ToLowerInvariant(), A("2LHYqNitINi12YbZgQ=="), A("2KPZsdio2KfYrSDYtdmG2YE=")) Then
+                    If VelratoCanonicalTerms.ContainsAny(VelratoCanonicalTerms.NormalizeArabic(plan.UserText & "").ToLowerInvariant(), A("2LHYqNitINi12YbZgQ=="), A("2KPZsdio2KfYrSDYtdmG2YE=")) Then
                         Return A("2LHYqNit2YrYqSDYp9mE2KPYtdmG2KfZgSDYrdiz2Kgg2LXZhtmB")
                     End If
                     Return A("2LHYqNit2YrYqSDYp9mE2KPYtdmG2KfZgSDYrdiz2Kgg2YHYp9iq2YjYsdip")
@@ -1079,7 +1079,7 @@ Public NotInheritable Class SilaResultFormatter
     End Function
 
     Private Shared Function ResolveNumericRule(plan As SilaQueryPlan, columnName As String, value As Object, decimalValue As Decimal) As String
-        Dim normalizedColumn = SilaCanonicalTerms.NormalizeArabic(columnName & "").ToLowerInvariant()
+        Dim normalizedColumn = VelratoCanonicalTerms.NormalizeArabic(columnName & "").ToLowerInvariant()
         Dim measure = (If(plan IsNot Nothing, plan.Measure & "", "")).Trim().ToLowerInvariant()
         Dim domain = (If(plan IsNot Nothing, plan.Domain & "", "")).Trim().ToLowerInvariant()
         If IsIdentifierColumn(normalizedColumn) Then Return "identifier_integer"
@@ -1295,7 +1295,7 @@ Public NotInheritable Class SilaResultFormatter
     Private Shared Function BuildItemNameLikePattern(term As String) As String
         Dim escapedPieces As New List(Of String)()
         For Each piece In (term & "").Split("'"c)
-            escapedPieces.Add(SilaCanonicalTerms.EscapeSqlLikeValue(piece))
+            escapedPieces.Add(VelratoCanonicalTerms.EscapeSqlLikeValue(piece))
         Next
         Return "N'%" & String.Join("' + NCHAR(39) + N'", escapedPieces.ToArray()) & "%'"
     End Function

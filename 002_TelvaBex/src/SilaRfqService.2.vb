@@ -273,8 +273,8 @@ Public NotInheritable Class SilaRfqService
             Dim expected As Date? = Nothing
             If quote IsNot Nothing AndAlso quote.LeadDays.HasValue Then expected = Date.Today.AddDays(Math.Max(0, quote.LeadDays.Value))
 
-            Dim created = SilaOrderDocumentFactory.CreateFromSource(connection, transaction,
-                New SilaOrderCreateRequest() With {
+            Dim created = VelratoOrderDocumentFactory.CreateFromSource(connection, transaction,
+                New VelratoOrderCreateRequest() With {
                     .SourceDocType = sheetId, .SourceFatoraID = fatoraId, .Kind = SilaDocumentLinkKind.OrderFromRequest,
                     .TargetSheetID = orderSheetId, .LineQuantities = qtyLines,
                     .LinePrices = If(priceLines.Count = 0, Nothing, priceLines), .TreeID = group.Key, .ExpectedDate = expected,
@@ -312,7 +312,7 @@ Public NotInheritable Class SilaRfqService
     Private Shared Sub RequireRequest(connection As SqlConnection, transaction As SqlTransaction, sheetId As Long, fatoraId As Long)
         If Not SchemaReady(connection, transaction) Then Throw New InvalidOperationException("قاعدة الشركة تحتاج تحديثًا لعروض الموردين؛ أعد تسجيل الدخول.")
         ' Quotes apply only to book type 13 with the order workflow active for it.
-        If SilaOrderWorkflowSettings.ReadBook(connection, transaction, sheetId).BookType <> 13 OrElse Not SilaOrderWorkflowSettings.IsActiveFor(connection, transaction, sheetId) Then
+        If VelratoOrderWorkflowSettings.ReadBook(connection, transaction, sheetId).BookType <> 13 OrElse Not VelratoOrderWorkflowSettings.IsActiveFor(connection, transaction, sheetId) Then
             Throw New InvalidOperationException("عروض الموردين تخص طلب شراء داخل دورة الأوامر.")
         End If
         If SilaDocumentLinkService.ReadHeader(connection, transaction, sheetId, fatoraId) Is Nothing Then Throw New InvalidOperationException("طلب الشراء غير موجود.")

@@ -92,7 +92,7 @@ Public NotInheritable Class SilaRoleResourceAuthorization
                 If accessDef IsNot Nothing AndAlso
                     Not String.Equals(accessDef.PermissionKey, definition.PermissionKey, StringComparison.OrdinalIgnoreCase) AndAlso
                     Not RoleActionAllowed(role, accessDef, enforcementEnabled, legacyDefaultAllowed) Then Continue For
-                If SilaPermissionActionContract.RequiresViewForAuthorization(role, definition) Then
+                If VelratoPermissionActionContract.RequiresViewForAuthorization(role, definition) Then
                     Dim viewDef = SilaPermissionCatalog.Find(resource & ".view")
                     If viewDef Is Nothing OrElse Not RoleActionAllowed(role, viewDef, enforcementEnabled, legacyDefaultAllowed) Then Continue For
                 End If
@@ -235,7 +235,7 @@ Public NotInheritable Class SilaRoleResourceAuthorization
         enforcementEnabled As Boolean,
         legacyDefaultAllowed As Boolean,
         Optional prior As VelratoPriorPolicySnapshot = Nothing) As Boolean
-        Dim effective = SilaPermissionActionContract.ResolveForAuthorization(role, definition)
+        Dim effective = VelratoPermissionActionContract.ResolveForAuthorization(role, definition)
         Return RoleActionCore(role, effective, enforcementEnabled, legacyDefaultAllowed,
             prior IsNot Nothing, prior IsNot Nothing AndAlso prior.HistoricalC, prior IsNot Nothing AndAlso prior.HistoricalS)
     End Function
@@ -267,7 +267,7 @@ Public NotInheritable Class SilaRoleResourceAuthorization
         priorHistoricalC As Boolean,
         priorHistoricalS As Boolean) As Boolean
         If role Is Nothing OrElse definition Is Nothing Then Return False
-        If Not SilaPermissionActionContract.CanSupply(role, definition) Then Return False
+        If Not VelratoPermissionActionContract.CanSupply(role, definition) Then Return False
         If role.ReviewedResources.Contains(definition.ResourceKey) Then
             Return If(enforcementEnabled,
                 role.GrantedKeys.Contains(definition.PermissionKey),
@@ -381,7 +381,7 @@ Public NotInheritable Class SilaRoleResourceAuthorization
                 If accessDef IsNot Nothing AndAlso
                     Not String.Equals(accessDef.PermissionKey, definition.PermissionKey, StringComparison.OrdinalIgnoreCase) AndAlso
                     Not RoleActionAllowed(role, accessDef, enforcementEnabled, legacyDefaultAllowed) Then Continue For
-                If SilaPermissionActionContract.RequiresViewForAuthorization(role, definition) Then
+                If VelratoPermissionActionContract.RequiresViewForAuthorization(role, definition) Then
                     Dim viewDef = SilaPermissionCatalog.Find(resource & ".view")
                     If viewDef Is Nothing OrElse Not RoleActionAllowed(role, viewDef, enforcementEnabled, legacyDefaultAllowed) Then Continue For
                 End If

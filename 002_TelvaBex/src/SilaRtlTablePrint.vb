@@ -51,7 +51,7 @@ Friend NotInheritable Class SilaRtlTablePrint
                 If c = table.ImageColumnIndex Then
                     ' Fit the picture to the cell boundaries so the whole
                     ' picture shows proportionately (no cropping, no stretching).
-                    Dim fitted = SilaItemImageThumbnailCache.FitThumbnail(TryCast(view.GetRowCellValue(row, visibleColumns(c)), Byte()), 192)
+                    Dim fitted = VelratoItemImageThumbnailCache.FitThumbnail(TryCast(view.GetRowCellValue(row, visibleColumns(c)), Byte()), 192)
                     If fitted IsNot Nothing Then
                         ' Keyed by Rows.Count before the Add below, which is the index this row is
                         ' about to get. A row whose picture is Nothing has no entry and prints a
@@ -283,7 +283,7 @@ Friend NotInheritable Class SilaRtlTablePrint
                 ' The header row is measured with the bold header font at the same column widths
                 ' as the body.
                 Dim headerHeight = RowHeight(table.Headers, columnWidths, headerFont, Enumerable.Repeat(False, table.Headers.Count).ToList())
-                DrawRow(e.Graph, table.Headers, columnWidths, bandHeight, headerHeight, headerFont, SilaPrintPalette.Header, Enumerable.Repeat(False, table.Headers.Count).ToList())
+                DrawRow(e.Graph, table.Headers, columnWidths, bandHeight, headerHeight, headerFont, VelratoPrintPalette.Header, Enumerable.Repeat(False, table.Headers.Count).ToList())
             End Sub
 
         AddHandler report.CreateDetailArea,
@@ -302,7 +302,7 @@ Friend NotInheritable Class SilaRtlTablePrint
                         height = Math.Max(height, ImageCellHeight)
                     End If
                     ' Odd-indexed rows (the second, fourth, and so on) get the zebra color.
-                    DrawRow(e.Graph, cells, columnWidths, top, height, rowFont, If(r Mod 2 = 1, SilaPrintPalette.Zebra, Color.White), table.Numeric, table.ImageColumnIndex, rowPicture)
+                    DrawRow(e.Graph, cells, columnWidths, top, height, rowFont, If(r Mod 2 = 1, VelratoPrintPalette.Zebra, Color.White), table.Numeric, table.ImageColumnIndex, rowPicture)
                     ' Rows are stacked back to back. Where pages break is left to the printing
                     ' system, with bricks that are not separable.
                     top += height
@@ -331,7 +331,7 @@ Friend NotInheritable Class SilaRtlTablePrint
             ' are set again for every cell.
             graph.Font = font
             graph.BackColor = back
-            graph.BorderColor = SilaPrintPalette.Rule
+            graph.BorderColor = VelratoPrintPalette.Rule
             graph.BorderWidth = 1.0F
             If c = imageColumnIndex AndAlso picture IsNot Nothing Then
                 Using ms As IO.MemoryStream = New IO.MemoryStream(picture, False)

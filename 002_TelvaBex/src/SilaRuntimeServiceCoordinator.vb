@@ -32,8 +32,8 @@ Public NotInheritable Class SilaRuntimeServiceCoordinator
             CancelCompanyWarmup()
             cancellation = New CancellationTokenSource()
             _companyWarmupCancellation = cancellation
-            SilaReadOnlyDataLoader.ClearSessionCache()
-            SilaWorkspaceReferenceCache.Invalidate()
+            VelratoReadOnlyDataLoader.ClearSessionCache()
+            VelratoWorkspaceReferenceCache.Invalidate()
         End SyncLock
         ' Requests resume only after the previous company's caches were cleared above.
         RequestGate.Resume()
@@ -68,10 +68,10 @@ Public NotInheritable Class SilaRuntimeServiceCoordinator
                 Async Function()
                     Try
                         cancellation.Token.ThrowIfCancellationRequested()
-                        Await SilaWorkspaceReferenceCache.WarmAsync(cancellation.Token).ConfigureAwait(False)
+                        Await VelratoWorkspaceReferenceCache.WarmAsync(cancellation.Token).ConfigureAwait(False)
 
                         cancellation.Token.ThrowIfCancellationRequested()
-                        Await SilaInvoiceStartupCache.WarmUpCompanyInvoiceDataAsync(cancellation.Token).ConfigureAwait(False)
+                        Await VelratoInvoiceStartupCache.WarmUpCompanyInvoiceDataAsync(cancellation.Token).ConfigureAwait(False)
                     Catch ex As OperationCanceledException
                     Catch ex As Exception
                         Trace.WriteLine("Company scope warmup failed: " & ex.ToString())
@@ -111,18 +111,18 @@ Public NotInheritable Class SilaRuntimeServiceCoordinator
             End If
             _userScopeKey = information.CacheKey
         End SyncLock
-        SilaWorkspaceIdleAutoLoadCoordinator.ResetSession()
+        VelratoWorkspaceIdleAutoLoadCoordinator.ResetSession()
         mainForm.SetRuntimeUserServicesEnabled(True)
         mainForm.RunDeferredUserStartupServices()
         TelvaBexModule.OBJ.ResetAmbientConnection()
     End Sub
 
     Public Shared Sub StopUserScope(ByVal mainForm As FrmMain)
-        SilaDocumentClassificationRuntime.StopCurrent()
+        VelratoDocumentClassificationRuntime.StopCurrent()
         SilaPermissionEvaluator.Invalidate()
         SilaPermissionEvaluator.ForgetLastKnownGood()
         TelvaBexModule.OBJ.ResetAmbientConnection()
-        SilaWorkspaceIdleAutoLoadCoordinator.CancelAll()
+        VelratoWorkspaceIdleAutoLoadCoordinator.CancelAll()
         SyncLock SyncRoot
             _userScopeKey = String.Empty
         End SyncLock
@@ -133,11 +133,11 @@ Public NotInheritable Class SilaRuntimeServiceCoordinator
     End Sub
 
     Public Shared Sub ResetCompanyScope()
-        SilaDocumentClassificationRuntime.StopCurrent()
+        VelratoDocumentClassificationRuntime.StopCurrent()
         SilaPermissionEvaluator.Invalidate()
         SilaPermissionEvaluator.ForgetLastKnownGood()
         SilaPermissionV2SchemaService.ResetConnectionCache()
-        SilaWorkspaceIdleAutoLoadCoordinator.CancelAll()
+        VelratoWorkspaceIdleAutoLoadCoordinator.CancelAll()
         SyncLock SyncRoot
             ' Clearing both keys makes the next StartCompanyScope for the same company run in
             ' full.
@@ -145,8 +145,8 @@ Public NotInheritable Class SilaRuntimeServiceCoordinator
             _companyScopeKey = String.Empty
             _userScopeKey = String.Empty
             VelratoSessionContext.Clear()
-            SilaWorkspaceReferenceCache.Invalidate()
-            SilaReadOnlyDataLoader.ClearSessionCache()
+            VelratoWorkspaceReferenceCache.Invalidate()
+            VelratoReadOnlyDataLoader.ClearSessionCache()
         End SyncLock
         SilaBranchMode.Clear()
     End Sub

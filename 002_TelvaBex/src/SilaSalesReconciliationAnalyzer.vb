@@ -143,9 +143,9 @@ Public NotInheritable Class SilaSalesReconciliationAnalyzer
         If LooksLikeInventoryCostReconciliationRequest(text) Then Return True
 
         Dim hasInvoiceKind As Boolean = DetectInvoiceDocumentKind(text) <> ""
-        Dim hasAccount As Boolean = SilaCanonicalTerms.ContainsAny(text, {"حساب ", "حساب مبيعات", "حساب المبيعات", "حساب مشتريات", "حساب مردودات", "مبيعات البضاعة", "مشتريات لغرض البيع", "حساب الايراد", "حساب الإيراد"})
-        Dim hasCompareIntent As Boolean = SilaCanonicalTerms.ContainsAny(text, {"قارن", "مقارنة", "مطابقة", "طابق", "يطابق", "حلل", "تحليل", "اربط", "الربط", "ربط", "فرق", "فروقات", "يوجد فرق", "لا تساوي", "لا يساوي", "لا تطابق", "راجع", "قيودها", "قيدها", "ليس لها قيد", "لا يوجد لها قيد", "بدون فاتورة", "بدون فواتير", "من ناحية القيود"})
-        Dim hasQaidScope As Boolean = SilaCanonicalTerms.ContainsAny(text, {"قيود", "قيد", "من ناحية القيود", "كقيود", "القيد المالي", "القيود المالية"})
+        Dim hasAccount As Boolean = VelratoCanonicalTerms.ContainsAny(text, {"حساب ", "حساب مبيعات", "حساب المبيعات", "حساب مشتريات", "حساب مردودات", "مبيعات البضاعة", "مشتريات لغرض البيع", "حساب الايراد", "حساب الإيراد"})
+        Dim hasCompareIntent As Boolean = VelratoCanonicalTerms.ContainsAny(text, {"قارن", "مقارنة", "مطابقة", "طابق", "يطابق", "حلل", "تحليل", "اربط", "الربط", "ربط", "فرق", "فروقات", "يوجد فرق", "لا تساوي", "لا يساوي", "لا تطابق", "راجع", "قيودها", "قيدها", "ليس لها قيد", "لا يوجد لها قيد", "بدون فاتورة", "بدون فواتير", "من ناحية القيود"})
+        Dim hasQaidScope As Boolean = VelratoCanonicalTerms.ContainsAny(text, {"قيود", "قيد", "من ناحية القيود", "كقيود", "القيد المالي", "القيود المالية"})
         ' The contrast patterns allow up to 40 characters on each side of the connector word. They
         ' accept either direction: invoices compared with an account or entries, or an account or
         ' entries compared with invoices.
@@ -173,13 +173,13 @@ Public NotInheritable Class SilaSalesReconciliationAnalyzer
         If text = "" Then Return False
 
         Dim hasInvoiceKind As Boolean = DetectInvoiceDocumentKind(text) <> "" OrElse text.Contains("فاتورة") OrElse text.Contains("فواتير")
-        Dim hasInventoryAccount As Boolean = SilaCanonicalTerms.ContainsAny(text,
+        Dim hasInventoryAccount As Boolean = VelratoCanonicalTerms.ContainsAny(text,
             {"حساب المخزون السلعي", "المخزون السلعي", "حساب المخزون", "حسابات المخزون", "مخزون سلعي"})
-        Dim hasCostWord As Boolean = SilaCanonicalTerms.ContainsAny(text,
+        Dim hasCostWord As Boolean = VelratoCanonicalTerms.ContainsAny(text,
             {"بالتكلفة", "التكلفة", "اجمالي التكلفة", "إجمالي التكلفة", "القيمة بالتكلفة", "قيمتها الاجمالية بالتكلفة", "قيمة التكلفة", "تكلفة الفاتورة"})
-        Dim hasCompareIntent As Boolean = SilaCanonicalTerms.ContainsAny(text,
+        Dim hasCompareIntent As Boolean = VelratoCanonicalTerms.ContainsAny(text,
             {"قارن", "مطابقة", "طابق", "فرق", "فروقات", "راجع", "حلل", "تحليل", "لا تساوي", "لا يساوي", "لا تطابق"})
-        Dim hasQaidScope As Boolean = SilaCanonicalTerms.ContainsAny(text,
+        Dim hasQaidScope As Boolean = VelratoCanonicalTerms.ContainsAny(text,
             {"الجرد المستمر", "جرد مستمر", "كقيود", "قيدها", "قيودها", "القيد المالي"})
 
         If Not hasInvoiceKind OrElse Not hasInventoryAccount Then Return False
@@ -197,25 +197,25 @@ Public NotInheritable Class SilaSalesReconciliationAnalyzer
         Dim t As String = If(normalizedText, "")
         If t = "" Then Return ""
 
-        If SilaCanonicalTerms.ContainsAny(t, {
+        If VelratoCanonicalTerms.ContainsAny(t, {
             "مردودات المشتريات", "مردودات مشتريات", "مردود مشتريات", "مرتجع مشتريات", "مرتجعات مشتريات"
         }) Then Return "purchase_return"
 
-        If SilaCanonicalTerms.ContainsAny(t, {
+        If VelratoCanonicalTerms.ContainsAny(t, {
             "مردودات المبيعات", "مردودات مبيعات", "مردود مبيعات", "مرتجع مبيعات", "مرتجعات مبيعات"
         }) Then Return "sales_return"
 
-        If SilaCanonicalTerms.ContainsAny(t, {
+        If VelratoCanonicalTerms.ContainsAny(t, {
             "مشتريات مبدئية", "مشتريات مبدئيه", "فواتير مشتريات مبدئية", "فاتورة مشتريات مبدئية",
             "طلب شراء", "طلبات الشراء"
         }) Then Return "purchase_preliminary"
 
-        If SilaCanonicalTerms.ContainsAny(t, {
+        If VelratoCanonicalTerms.ContainsAny(t, {
             "مبيعات مبدئية", "مبيعات مبدئيه", "فواتير مبيعات مبدئية", "فاتورة مبيعات مبدئية",
             "عرض سعر", "عروض الأسعار"
         }) Then Return "sales_preliminary"
 
-        If SilaCanonicalTerms.ContainsAny(t, {
+        If VelratoCanonicalTerms.ContainsAny(t, {
             "فواتير المشتريات", "فواتير مشتريات",
             "حركة فواتير المشتريات", "حركة فواتير مشتريات",
             "فاتورة مشتريات"
@@ -223,7 +223,7 @@ Public NotInheritable Class SilaSalesReconciliationAnalyzer
             Return "purchases"
         End If
 
-        If SilaCanonicalTerms.ContainsAny(t, {
+        If VelratoCanonicalTerms.ContainsAny(t, {
             "فواتير المبيعات", "فواتير مبيعات",
             "حركة فواتير المبيعات", "حركة فواتير مبيعات",
             "فواتير البيع", "فاتورة مبيعات"
@@ -374,7 +374,7 @@ Public NotInheritable Class SilaSalesReconciliationAnalyzer
         If draft Is Nothing Then Return True
         If Not (If(normalized, "")).Contains("دفتر") Then Return True
 
-        Dim sheetResult As SilaEntityResolutionResult = SilaSheetResolver.ResolveInvoiceDocumentKind(draft.InvoiceDocumentKind, userText, logContext)
+        Dim sheetResult As SilaEntityResolutionResult = VelratoSheetResolver.ResolveInvoiceDocumentKind(draft.InvoiceDocumentKind, userText, logContext)
         If sheetResult IsNot Nothing AndAlso sheetResult.IsResolved Then
             ' A resolved sheet with no id gives 0, which the invoice conditions treat as "all
             ' sheets".
@@ -508,7 +508,7 @@ Public NotInheritable Class SilaSalesReconciliationAnalyzer
         SilaAiSessionStore.SavePendingPlan(pending)
         ' The picker is built from pending.SessionId after saving. That is the id
         ' ProcessPendingRevenueAccountPick later uses to remove the session.
-        Dim picker As Object = SilaTelegramInlinePicker.BuildPicker(pending.SessionId, "account", options, logContext)
+        Dim picker As Object = VelratoTelegramInlinePicker.BuildPicker(pending.SessionId, "account", options, logContext)
         Dim sb As New StringBuilder()
         sb.AppendLine("الحساب المطلوب للمطابقة غير واضح:")
         sb.AppendLine("«" & draft.RevenueAccountText & "»")

@@ -185,7 +185,7 @@ Public Partial Class SilaSaveStatusBar
     Private Sub RefreshRecord()
         ' Converted with the invariant culture so the value passed is the same under any UI
         ' culture.
-        _state.SelectRecord(RecordKey(), Convert.ToString(SilaConnectionSettings.Company_db, Globalization.CultureInfo.InvariantCulture))
+        _state.SelectRecord(RecordKey(), Convert.ToString(VelratoConnectionSettings.Company_db, Globalization.CultureInfo.InvariantCulture))
     End Sub
 
     Private Sub ValueChanged(sender As Object, e As EventArgs)

@@ -119,7 +119,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
             ' currencies may be partly built when the exception occurs, so it is disposed here
             ' because the caller never receives it.
             If currencies IsNot Nothing Then currencies.Dispose()
-            SilaFailureDiagnostics.Capture(ex, "ScopedAccountBalance.Currencies", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "ScopedAccountBalance.Currencies", "", Nothing)
             Return Nothing
         End Try
     End Function
@@ -187,13 +187,13 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
         project As Long?) As SilaScopedAccountBalanceRequest
         Dim request As SilaScopedAccountBalanceRequest = Nothing
         Try
-            Dim actor As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+            Dim actor As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
             request = New SilaScopedAccountBalanceRequest(
                 source,
                 actor,
                 CLng(OBJ.ToDec(CurrentBranchID, Nothing)),
                 selected,
-                SilaWorkspaceAuthorizationService.CurrentPermissionIdentity(),
+                VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity(),
                 CurrentSessionKey(),
                 tree,
                 currency,
@@ -220,7 +220,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
             request.ProgramSnapshot.ImportRow(ProgDr)
             request.LocalCaptureValid = LocalCurrent(request)
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "ScopedAccountBalance.CaptureLocal", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "ScopedAccountBalance.CaptureLocal", "", Nothing)
         End Try
         Return request
     End Function
@@ -254,7 +254,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
                 user.ProgDr = request.ProgramSnapshot.Rows(0)
                 user.CurrentBranchID = request.WorkBranch
 
-                request.CurrencyAccess = SilaModuleAccessService.ScopeAvailable("Currency")
+                request.CurrencyAccess = VelratoModuleAccessService.ScopeAvailable("Currency")
                 ' A foreign currency needs the Currency scope. The base currency records
                 ' CurrencyAccess without being denied here.
                 If request.CurrencyID <> request.BaseCurrencyID AndAlso Not request.CurrencyAccess Then
@@ -278,7 +278,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
                                                                                 request.Actor) AndAlso
                     LocalCurrent(request) Then request.CaptureState = SilaScopedAccountBalanceState.Complete
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "ScopedAccountBalance.Authority", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "ScopedAccountBalance.Authority", "", Nothing)
             request.CaptureState = SilaScopedAccountBalanceState.Unavailable
         End Try
     End Sub
@@ -301,7 +301,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
         Catch ex As UnauthorizedAccessException
             request.CaptureState = SilaScopedAccountBalanceState.Denied
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "ScopedAccountBalance.Scope", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "ScopedAccountBalance.Scope", "", Nothing)
             request.CaptureState = SilaScopedAccountBalanceState.Unavailable
         End Try
     End Sub
@@ -375,7 +375,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
         Catch ex As UnauthorizedAccessException
             Return Failed(request, SilaScopedAccountBalanceState.Denied)
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "ScopedAccountBalance.Read", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "ScopedAccountBalance.Read", "", Nothing)
             Return Failed(request, SilaScopedAccountBalanceState.Unavailable)
         End Try
     End Function

@@ -175,7 +175,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
                 End Using
             End Using
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "ScopedAccountBalance.Connection", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "ScopedAccountBalance.Connection", "", Nothing)
             Return Failed(request, SilaScopedAccountBalanceState.Unavailable)
         End Try
     End Function
@@ -206,10 +206,10 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
             End If
             Return request IsNot Nothing AndAlso OBJ IsNot Nothing AndAlso OBJ.SQLconn IsNot Nothing AndAlso
                 SameCompany(request.Source, OBJ.SQLconn.ConnectionString) AndAlso
-                request.Actor = SilaWorkspaceAuthorizationService.CurrentUserNumber() AndAlso
+                request.Actor = VelratoWorkspaceAuthorizationService.CurrentUserNumber() AndAlso
                 request.WorkBranch = CLng(OBJ.ToDec(CurrentBranchID, Nothing)) AndAlso
                 request.BaseCurrencyID = CLng(OBJ.ToDec(SysCurrID, Nothing)) AndAlso
-                request.PermissionIdentity = SilaWorkspaceAuthorizationService.CurrentPermissionIdentity() AndAlso
+                request.PermissionIdentity = VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity() AndAlso
                 request.SessionKey = CurrentSessionKey()
         Catch
             ' A failure in any comparison counts as not current.

@@ -148,7 +148,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
             ' Cancelling the command makes Fill fail with a provider error. This rethrows that as
             ' cancellation instead of logging it as a failure.
             token.ThrowIfCancellationRequested()
-            SilaFailureDiagnostics.Capture(ex, "ScopedAccountBalance.BatchCurrencies", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "ScopedAccountBalance.BatchCurrencies", "", Nothing)
             Return New SilaScopedAccountCurrencyBatchResult(request, result)
         End Try
     End Function

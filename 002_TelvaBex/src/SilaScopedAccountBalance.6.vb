@@ -131,7 +131,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
             ' A SqlException caused by command.Cancel surfaces here. This turns it back into
             ' cancellation instead of Unavailable.
             token.ThrowIfCancellationRequested()
-            SilaFailureDiagnostics.Capture(ex, "ScopedAccountBalance.Batch", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "ScopedAccountBalance.Batch", "", Nothing)
             Return FailedAccounts(request, ids, SilaScopedAccountBalanceState.Unavailable)
         End Try
     End Function
@@ -252,7 +252,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
             Throw
         Catch ex As Exception
             token.ThrowIfCancellationRequested()
-            SilaFailureDiagnostics.Capture(ex, "ScopedAccountBalance.OtherMarkers", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "ScopedAccountBalance.OtherMarkers", "", Nothing)
             Return New Dictionary(Of Long, String)()
         End Try
     End Function

@@ -121,7 +121,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
                 End Using
             End Using
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "ScopedAccountBalance.AccountReport", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "ScopedAccountBalance.AccountReport", "", Nothing)
             Return FailedAccountReport(request)
         End Try
     End Function

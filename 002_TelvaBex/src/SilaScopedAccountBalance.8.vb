@@ -152,7 +152,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
                                 .ProgDr = settings.Rows(0)
                                 .CurrentBranchID = Convert.ToInt64(authority("CurrentBranchID"), CultureInfo.InvariantCulture)
                             End With
-                            If Not SilaModuleAccessService.ScopeAvailable("Currency") Then
+                            If Not VelratoModuleAccessService.ScopeAvailable("Currency") Then
                                 Return FailedAccountReport(Nothing)
                             End If
                         End Using
@@ -211,7 +211,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
         Catch ex As Exception
             ' Any exception is logged and treated as a failure. The request is Nothing if the
             ' exception came before the request was built.
-            SilaFailureDiagnostics.Capture(ex, "ScopedAccountBalance.WebReport", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "ScopedAccountBalance.WebReport", "", Nothing)
             Return FailedAccountReport(request)
         End Try
     End Function
@@ -288,7 +288,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
                             .ProgDr = settings.Rows(0)
                             .CurrentBranchID = request.WorkBranch
                         End With
-                        If Not SilaModuleAccessService.ScopeAvailable("Currency") Then Return False
+                        If Not VelratoModuleAccessService.ScopeAvailable("Currency") Then Return False
                     End Using
                 End If
                 ' This needs exactly one row. The effective branch must still equal the

@@ -78,13 +78,13 @@ Public Module SilaScreenLayoutMenuHelper
         Try : VelratoScreenLayoutService.EnsureTable() : Catch : End Try
         ScanOpenForms()
         ScanTimer = New Timer()
-        ScanTimer.Interval = If(SilaWorkspacePerformanceOptions.EnablePerformanceTrace, 500, 1500)
+        ScanTimer.Interval = If(VelratoWorkspacePerformanceOptions.EnablePerformanceTrace, 500, 1500)
         AddHandler ScanTimer.Tick, AddressOf ScanTimer_Tick
         ScanTimer.Start()
     End Sub
 
     Private Sub ScanTimer_Tick(sender As Object, e As EventArgs)
-        Dim preferredInterval = If(SilaWorkspacePerformanceOptions.EnablePerformanceTrace, 500, 1500)
+        Dim preferredInterval = If(VelratoWorkspacePerformanceOptions.EnablePerformanceTrace, 500, 1500)
         ' The trace option may change while the app runs, so the interval is checked again on
         ' every tick: 500 ms while tracing, 1500 ms otherwise.
         If ScanTimer IsNot Nothing AndAlso ScanTimer.Interval <> preferredInterval Then ScanTimer.Interval = preferredInterval
@@ -106,7 +106,7 @@ Public Module SilaScreenLayoutMenuHelper
                 ' When the single-scan switch is on, an invoice with its first load still pending
                 ' is skipped and left out of AttachedForms. A later tick picks it up once the load
                 ' has finished.
-                If Not (SilaStartupPerformanceSwitches.InvoiceLayoutSingleScan AndAlso
+                If Not (VelratoStartupPerformanceSwitches.InvoiceLayoutSingleScan AndAlso
                     TypeOf frm Is FrmFatora AndAlso
                     DirectCast(frm, FrmFatora).HasPendingInvoiceInitialLoad()) Then
                     AttachNewForm(frm)
@@ -159,7 +159,7 @@ Public Module SilaScreenLayoutMenuHelper
     Private Sub AttachFormOpenWatch(ownerForm As Form)
         ' Timing runs only while tracing. For a form that has no handle yet, a null placeholder is
         ' stored and the stopwatch starts at HandleCreated.
-        If Not SilaWorkspacePerformanceOptions.EnablePerformanceTrace OrElse FormOpenWatches.ContainsKey(ownerForm) Then Return
+        If Not VelratoWorkspacePerformanceOptions.EnablePerformanceTrace OrElse FormOpenWatches.ContainsKey(ownerForm) Then Return
         Try
             If ownerForm.IsHandleCreated Then
                 FormOpenWatches(ownerForm) = Stopwatch.StartNew()
@@ -272,7 +272,7 @@ Public Module SilaScreenLayoutMenuHelper
     End Sub
 
     Private Function UseSingleInvoiceLayoutScan(ownerForm As Form) As Boolean
-        Return TypeOf ownerForm Is FrmFatora AndAlso SilaStartupPerformanceSwitches.InvoiceLayoutSingleScan
+        Return TypeOf ownerForm Is FrmFatora AndAlso VelratoStartupPerformanceSwitches.InvoiceLayoutSingleScan
     End Function
 
     Private Sub AttachForm(ownerForm As Form)

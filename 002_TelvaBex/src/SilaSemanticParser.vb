@@ -60,7 +60,7 @@ Public NotInheritable Class SilaSemanticParser
         userText = If(userText, "")
         Dim plan As New SilaQueryPlan() With {
             .UserText = userText,
-            .Domain = SilaDomainCatalog.InferDomainFromText(userText),
+            .Domain = VelratoDomainCatalog.InferDomainFromText(userText),
             .Action = InferActionFromText(userText)
         }
         ' Only detail, movement and statement actions produce row-level output. Every other action
@@ -68,7 +68,7 @@ Public NotInheritable Class SilaSemanticParser
         plan.DetailLevel = If(plan.Action = "detail" OrElse
                               plan.Action = "movement" OrElse
                               plan.Action = "statement", "detail", "summary")
-        plan.Measure = SilaBusinessMetricsCatalog.InferMetric(plan.Domain, plan.Action, userText, plan.DetailLevel)
+        plan.Measure = VelratoBusinessMetricsCatalog.InferMetric(plan.Domain, plan.Action, userText, plan.DetailLevel)
         plan.DateRange.Kind = InferDateRangeKind(userText)
 
         PopulateFallbackEntities(plan, userText)
@@ -77,8 +77,8 @@ Public NotInheritable Class SilaSemanticParser
                 ' Digits are normalized to Western form first, so Arabic-Indic digits count. The
                 ' lookarounds require a run of exactly 6 to 20 digits. A run of 21 or more digits
                 ' yields no barcode at all.
-                If Not plan.Entities.Barcode.HasUserValue AndAlso Regex.IsMatch(SilaCanonicalTerms.NormalizeDigitsToWestern(userText), "(?<!\d)\d{6,20}(?!\d)") Then
-                    plan.Entities.Barcode.Text = Regex.Match(SilaCanonicalTerms.NormalizeDigitsToWestern(userText), "(?<!\d)\d{6,20}(?!\d)").Value
+                If Not plan.Entities.Barcode.HasUserValue AndAlso Regex.IsMatch(VelratoCanonicalTerms.NormalizeDigitsToWestern(userText), "(?<!\d)\d{6,20}(?!\d)") Then
+                    plan.Entities.Barcode.Text = Regex.Match(VelratoCanonicalTerms.NormalizeDigitsToWestern(userText), "(?<!\d)\d{6,20}(?!\d)").Value
                 End If
             Case "accounts"
                 If plan.Measure = "account_statement" OrElse plan.Measure = "account_balance" Then
@@ -98,31 +98,31 @@ Public NotInheritable Class SilaSemanticParser
         Dim value As String = If(userText, "")
         ' Checks run in order and the first hit wins. A question holding both a count word and a
         ' statement phrase becomes "count".
-        If SilaCanonicalTerms.ContainsAny(value, New String() {"عدد", "كم"}) Then Return "count"
-        If SilaCanonicalTerms.ContainsAny(value, New String() {"كشف حساب", "بيان حساب"}) Then Return "statement"
-        If SilaCanonicalTerms.ContainsAny(value, New String() {"حركة", "تحرك"}) Then Return "movement"
-        If SilaCanonicalTerms.ContainsAny(value, New String() {"اجمالي", "إجمالي", "مجموع", "قيمة"}) Then Return "aggregate"
-        If SilaCanonicalTerms.ContainsAny(value, New String() {"اكبر", "أكبر", "اعلى", "أعلى", "top"}) Then Return "ranking"
-        If SilaCanonicalTerms.ContainsAny(value, New String() {"تفصيل", "تفاصيل", "بنود"}) Then Return "detail"
-        If SilaCanonicalTerms.ContainsAny(value, New String() {"رصيد", "صافي"}) Then Return "balance"
-        If SilaCanonicalTerms.ContainsAny(value, New String() {"اعرض", "هات", "اعطني", "أعطني", "قائمة"}) Then Return "list"
+        If VelratoCanonicalTerms.ContainsAny(value, New String() {"عدد", "كم"}) Then Return "count"
+        If VelratoCanonicalTerms.ContainsAny(value, New String() {"كشف حساب", "بيان حساب"}) Then Return "statement"
+        If VelratoCanonicalTerms.ContainsAny(value, New String() {"حركة", "تحرك"}) Then Return "movement"
+        If VelratoCanonicalTerms.ContainsAny(value, New String() {"اجمالي", "إجمالي", "مجموع", "قيمة"}) Then Return "aggregate"
+        If VelratoCanonicalTerms.ContainsAny(value, New String() {"اكبر", "أكبر", "اعلى", "أعلى", "top"}) Then Return "ranking"
+        If VelratoCanonicalTerms.ContainsAny(value, New String() {"تفصيل", "تفاصيل", "بنود"}) Then Return "detail"
+        If VelratoCanonicalTerms.ContainsAny(value, New String() {"رصيد", "صافي"}) Then Return "balance"
+        If VelratoCanonicalTerms.ContainsAny(value, New String() {"اعرض", "هات", "اعطني", "أعطني", "قائمة"}) Then Return "list"
         Return "lookup"
     End Function
 
     Private Shared Function InferDateRangeKind(userText As String) As String
         Dim value As String = If(userText, "")
         ' Order matters here too. A text naming both today and a month range resolves to "today".
-        If SilaCanonicalTerms.ContainsAny(value, New String() {"اليوم", "هذا اليوم"}) Then Return "today"
-        If SilaCanonicalTerms.ContainsAny(value, New String() {"امس", "أمس"}) Then Return "yesterday"
-        If SilaCanonicalTerms.ContainsAny(value, New String() {"هذا الاسبوع", "هذا الأسبوع", "الاسبوع الحالي", "الأسبوع الحالي"}) Then Return "this_week"
-        If SilaCanonicalTerms.ContainsAny(value, New String() {"الاسبوع الماضي", "الأسبوع الماضي", "الاسبوع السابق", "الأسبوع السابق"}) Then Return "last_week"
-        If SilaCanonicalTerms.ContainsAny(value, New String() {"هذا الشهر", "الشهر الحالي"}) Then Return "this_month"
-        If SilaCanonicalTerms.ContainsAny(value, New String() {"الشهر الماضي", "الشهر السابق"}) Then Return "last_month"
-        If SilaCanonicalTerms.ContainsAny(value, New String() {"هذه السنه", "هذه السنة", "هذا العام", "السنة الحالية"}) Then Return "this_year"
-        If SilaCanonicalTerms.ContainsAny(value, New String() {"السنه الماضيه", "السنة الماضية", "السنه السابقه", "السنة السابقة", "العام الماضي", "العام السابق"}) Then Return "last_year"
+        If VelratoCanonicalTerms.ContainsAny(value, New String() {"اليوم", "هذا اليوم"}) Then Return "today"
+        If VelratoCanonicalTerms.ContainsAny(value, New String() {"امس", "أمس"}) Then Return "yesterday"
+        If VelratoCanonicalTerms.ContainsAny(value, New String() {"هذا الاسبوع", "هذا الأسبوع", "الاسبوع الحالي", "الأسبوع الحالي"}) Then Return "this_week"
+        If VelratoCanonicalTerms.ContainsAny(value, New String() {"الاسبوع الماضي", "الأسبوع الماضي", "الاسبوع السابق", "الأسبوع السابق"}) Then Return "last_week"
+        If VelratoCanonicalTerms.ContainsAny(value, New String() {"هذا الشهر", "الشهر الحالي"}) Then Return "this_month"
+        If VelratoCanonicalTerms.ContainsAny(value, New String() {"الشهر الماضي", "الشهر السابق"}) Then Return "last_month"
+        If VelratoCanonicalTerms.ContainsAny(value, New String() {"هذه السنه", "هذه السنة", "هذا العام", "السنة الحالية"}) Then Return "this_year"
+        If VelratoCanonicalTerms.ContainsAny(value, New String() {"السنه الماضيه", "السنة الماضية", "السنه السابقه", "السنة السابقة", "العام الماضي", "العام السابق"}) Then Return "last_year"
         ' Three digit groups separated by slash, dash or dot mark an explicit date, which is left
         ' for later resolution as "custom".
-        If Regex.IsMatch(SilaCanonicalTerms.NormalizeDigitsToWestern(value), "\d{1,4}[\/\-\.]\d{1,2}[\/\-\.]\d{1,4}") Then Return "custom"
+        If Regex.IsMatch(VelratoCanonicalTerms.NormalizeDigitsToWestern(value), "\d{1,4}[\/\-\.]\d{1,2}[\/\-\.]\d{1,4}") Then Return "custom"
         Return "none"
     End Function
 
@@ -130,18 +130,18 @@ Public NotInheritable Class SilaSemanticParser
         If plan Is Nothing Then Exit Sub
         If plan.Entities Is Nothing Then plan.Entities = New SilaPlanEntities()
 
-        Dim itemText As String = SilaCanonicalTerms.ExtractTextAfterKeywords(userText, New String() {"الصنف", "صنف", "المنتج", "منتج", "المادة", "مادة", "الباركود", "باركود"})
+        Dim itemText As String = VelratoCanonicalTerms.ExtractTextAfterKeywords(userText, New String() {"الصنف", "صنف", "المنتج", "منتج", "المادة", "مادة", "الباركود", "باركود"})
         itemText = CleanFallbackMovementEntityText(itemText, True)
         If itemText <> "" Then
             plan.Entities.Item.Text = itemText
         End If
 
-        Dim storeText As String = CleanFallbackMovementEntityText(SilaCanonicalTerms.ExtractTextAfterKeywords(userText, New String() {"المخزن", "مخزن", "المستودع", "مستودع"}), False)
+        Dim storeText As String = CleanFallbackMovementEntityText(VelratoCanonicalTerms.ExtractTextAfterKeywords(userText, New String() {"المخزن", "مخزن", "المستودع", "مستودع"}), False)
         If storeText <> "" Then
             plan.Entities.Store.Text = storeText
         End If
 
-        Dim accountText As String = CleanFallbackStatementAccountText(SilaCanonicalTerms.ExtractTextAfterKeywords(userText, New String() {"الحساب", "حساب", "العميل", "عميل", "المورد", "مورد"}))
+        Dim accountText As String = CleanFallbackStatementAccountText(VelratoCanonicalTerms.ExtractTextAfterKeywords(userText, New String() {"الحساب", "حساب", "العميل", "عميل", "المورد", "مورد"}))
         If accountText <> "" Then
             ' The same text is stored as both account and customer, because the keywords cover
             ' accounts, customers and suppliers alike.
@@ -151,9 +151,9 @@ Public NotInheritable Class SilaSemanticParser
 
         ' Outside the items domain, a digit run becomes a barcode only when a barcode keyword is
         ' present. Without that, long numbers such as amounts would be taken as barcodes.
-        If Regex.IsMatch(SilaCanonicalTerms.NormalizeDigitsToWestern(userText), "(?<!\d)\d{6,20}(?!\d)") AndAlso
-           SilaCanonicalTerms.ContainsAny(userText, New String() {"باركود", "barcode"}) Then
-            plan.Entities.Barcode.Text = Regex.Match(SilaCanonicalTerms.NormalizeDigitsToWestern(userText), "(?<!\d)\d{6,20}(?!\d)").Value
+        If Regex.IsMatch(VelratoCanonicalTerms.NormalizeDigitsToWestern(userText), "(?<!\d)\d{6,20}(?!\d)") AndAlso
+           VelratoCanonicalTerms.ContainsAny(userText, New String() {"باركود", "barcode"}) Then
+            plan.Entities.Barcode.Text = Regex.Match(VelratoCanonicalTerms.NormalizeDigitsToWestern(userText), "(?<!\d)\d{6,20}(?!\d)").Value
         End If
     End Sub
 
@@ -178,7 +178,7 @@ Public NotInheritable Class SilaSemanticParser
             ' For item text, a trailing store phrase is cut off, so an item followed by a store
             ' name keeps only the item part.
             result = Regex.Replace(result, "\s+(في|داخل|ب)?\s*(المخزن|مخزن|المستودع|مستودع)\s+.*$", "", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant).Trim()
-            Dim normalized As String = SilaCanonicalTerms.NormalizeArabic(result).Trim()
+            Dim normalized As String = VelratoCanonicalTerms.NormalizeArabic(result).Trim()
             ' When only a store phrase or a bare preposition remains, there is no item, and an
             ' empty result leaves the entity untouched.
             If normalized.StartsWith("في المخزن", StringComparison.OrdinalIgnoreCase) OrElse
@@ -196,7 +196,7 @@ Public NotInheritable Class SilaSemanticParser
     End Function
 
     Private Shared Function StripFallbackCostCenterSegment(value As String) As String
-        Dim normalized As String = SilaCanonicalTerms.NormalizeArabic(If(value, ""))
+        Dim normalized As String = VelratoCanonicalTerms.NormalizeArabic(If(value, ""))
         If normalized = "" Then Return ""
 
         ' Removes from the cost-center phrase to the end of the text. Something must follow the
@@ -231,7 +231,7 @@ Public NotInheritable Class SilaSemanticParser
         If domainText <> "accounts" Then Exit Sub
         If actionText <> "statement" AndAlso actionText <> "movement" AndAlso
            measureText <> "account_statement" AndAlso
-           Not SilaCanonicalTerms.ContainsAny(userText, New String() {"كشف حساب", "بيان حساب", "حركة حساب"}) Then
+           Not VelratoCanonicalTerms.ContainsAny(userText, New String() {"كشف حساب", "بيان حساب", "حركة حساب"}) Then
             Exit Sub
         End If
 
@@ -253,7 +253,7 @@ Public NotInheritable Class SilaSemanticParser
         ' Statement phrases are listed before the bare account word, so extraction starts after
         ' the fuller phrase when one is present.
         If Not plan.Entities.Account.HasUserValue Then
-            Dim accountText As String = SilaCanonicalTerms.ExtractTextAfterKeywords(userText, New String() {"كشف حساب", "بيان حساب", "حركة حساب", "الحساب", "حساب", "العميل", "عميل", "المورد", "مورد"})
+            Dim accountText As String = VelratoCanonicalTerms.ExtractTextAfterKeywords(userText, New String() {"كشف حساب", "بيان حساب", "حركة حساب", "الحساب", "حساب", "العميل", "عميل", "المورد", "مورد"})
             accountText = CleanFallbackStatementAccountText(accountText)
             If accountText <> "" Then plan.Entities.Account.Text = accountText
         End If
@@ -270,7 +270,7 @@ Public NotInheritable Class SilaSemanticParser
 
     Public Shared Function TryDetectStatementCurrencyFilter(userText As String, ByRef filterItem As VelratoPlanFilter) As Boolean
         filterItem = Nothing
-        Dim text As String = SilaCanonicalTerms.NormalizeDigitsToWestern(If(userText, ""))
+        Dim text As String = VelratoCanonicalTerms.NormalizeDigitsToWestern(If(userText, ""))
         If text = "" Then Return False
 
         ' An explicit id in the text wins over any name match. The digits are used as written and
@@ -293,12 +293,12 @@ Public NotInheritable Class SilaSemanticParser
             End If
         Next
 
-        Dim normalizedText As String = SilaCanonicalTerms.NormalizeArabic(text).ToLowerInvariant()
+        Dim normalizedText As String = VelratoCanonicalTerms.NormalizeArabic(text).ToLowerInvariant()
         Dim currencyRows As List(Of KeyValuePair(Of Long, String)) = LoadCurrencyNames()
         Dim bestCurrencyId As Long = 0
         Dim bestName As String = ""
         For Each entry As KeyValuePair(Of Long, String) In currencyRows
-            Dim normalizedName As String = SilaCanonicalTerms.NormalizeArabic(entry.Value).Trim().ToLowerInvariant()
+            Dim normalizedName As String = VelratoCanonicalTerms.NormalizeArabic(entry.Value).Trim().ToLowerInvariant()
             ' Names under two characters are skipped, so a single letter cannot match almost any
             ' question.
             If normalizedName = "" OrElse normalizedName.Length < 2 Then Continue For
@@ -337,11 +337,11 @@ Public NotInheritable Class SilaSemanticParser
         }
 
         For Each aliasEntry As KeyValuePair(Of String, String()) In aliases
-            If SilaCanonicalTerms.ContainsAny(normalizedText, aliasEntry.Value) Then
+            If VelratoCanonicalTerms.ContainsAny(normalizedText, aliasEntry.Value) Then
                 For Each currencyEntry As KeyValuePair(Of Long, String) In currencyRows
                     ' Rows match when their name contains the alias key. Plural forms in the text
                     ' still map to the singular key before this comparison.
-                    If SilaCanonicalTerms.NormalizeArabic(currencyEntry.Value).Trim().ToLowerInvariant().Contains(SilaCanonicalTerms.NormalizeArabic(aliasEntry.Key).ToLowerInvariant()) Then
+                    If VelratoCanonicalTerms.NormalizeArabic(currencyEntry.Value).Trim().ToLowerInvariant().Contains(VelratoCanonicalTerms.NormalizeArabic(aliasEntry.Key).ToLowerInvariant()) Then
                         filterItem = New VelratoPlanFilter() With {
                             .Field = "currency_id",
                             .Operator = "=",

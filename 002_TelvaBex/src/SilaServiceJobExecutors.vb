@@ -35,12 +35,12 @@ Public NotInheritable Class SilaServiceJobExecutors
                     Dim toDate As DateTime?
                     ' A payload that does not parse fails the job as bad scope instead of
                     ' rebuilding over an unintended range.
-                    If Not SilaServiceJobKinds.TryParseDateRangePayload(job.PayloadText, fromDate, toDate) Then
+                    If Not VelratoServiceJobKinds.TryParseDateRangePayload(job.PayloadText, fromDate, toDate) Then
                         Return Failed(ResultBadScope, "نطاق تاريخي غير صالح: " & job.PayloadText)
                     End If
 
                     ' Item 0 rebuilds every item.
-                    Dim work = SilaInventoryBalanceMaintenance.Refresh(connectionString, 0, fromDate, toDate, Nothing)
+                    Dim work = VelratoInventoryBalanceMaintenance.Refresh(connectionString, 0, fromDate, toDate, Nothing)
                     Return Ok("أعيد ترصيد " & work.ToString() & " صنفًا", work)
 
                 Case "stock.rebuild.item"
@@ -51,11 +51,11 @@ Public NotInheritable Class SilaServiceJobExecutors
 
                     Dim fromDate As DateTime?
                     Dim toDate As DateTime?
-                    If Not SilaServiceJobKinds.TryParseDateRangePayload(job.PayloadText, fromDate, toDate) Then
+                    If Not VelratoServiceJobKinds.TryParseDateRangePayload(job.PayloadText, fromDate, toDate) Then
                         Return Failed(ResultBadScope, "نطاق تاريخي غير صالح: " & job.PayloadText)
                     End If
 
-                    Dim work = SilaInventoryBalanceMaintenance.Refresh(connectionString, itemID.Value, fromDate, toDate, Nothing)
+                    Dim work = VelratoInventoryBalanceMaintenance.Refresh(connectionString, itemID.Value, fromDate, toDate, Nothing)
                     Return Ok("أعيد ترصيد الصنف " & itemID.Value.ToString(), work)
 
                 Case "item.cost.refresh"
@@ -89,7 +89,7 @@ Public NotInheritable Class SilaServiceJobExecutors
                 Case "webserver.update"
                     ' This kind builds its own outcome, so its code and text do not go through
                     ' Ok or Failed.
-                    Return SilaWebServiceUpdateJob.Run(job.PayloadText)
+                    Return VelratoWebServiceUpdateJob.Run(job.PayloadText)
 
                 Case "stock.cost.backdated"
                     ' Scope key is "doc:{sheet}:{invoice}", with both ids positive.

@@ -101,11 +101,11 @@ Public NotInheritable Class SilaServiceJobWorker
     ''' the suggested wait in seconds.
     ''' </summary>
     Public Shared Function Tick(connection As String, token As CancellationToken) As Integer
-        If Not SilaServiceJobRepository.Ready(connection) Then
+        If Not VelratoServiceJobRepository.Ready(connection) Then
             LastState = "طابور مهام سيلا غير مهيأ لهذه الشركة"
             Return NotReadyWaitSeconds
         End If
-        If Not SilaServiceJobRepository.JobsSwitchOn(connection) Then
+        If Not VelratoServiceJobRepository.JobsSwitchOn(connection) Then
             LastState = "طابور مهام سيلا معطل لهذه الشركة"
             Return NotReadyWaitSeconds
         End If
@@ -113,13 +113,13 @@ Public NotInheritable Class SilaServiceJobWorker
         ' A fresh id each tick; since the lease is released in Finally, another machine can
         ' take over between ticks.
         Dim workerID = Guid.NewGuid()
-        If Not SilaServiceJobRepository.TryTakeWorkerLease(connection, workerID, SilaMainDeviceIdentity.MachineName, HostMode(), WorkerLeaseMinutes) Then
+        If Not VelratoServiceJobRepository.TryTakeWorkerLease(connection, workerID, SilaMainDeviceIdentity.MachineName, HostMode(), WorkerLeaseMinutes) Then
             LastState = "يعمل عامل المهام على جهاز آخر"
             Return OtherWorkerWaitSeconds
         End If
 
         Try
-            SilaServiceJobRepository.Heartbeat(connection, workerID, StatusLine())
+            VelratoServiceJobRepository.Heartbeat(connection, workerID, StatusLine())
             Dim nowUtc = DateTime.UtcNow
             Dim hour = DateTime.Now.Hour
             Try
@@ -138,11 +138,11 @@ Public NotInheritable Class SilaServiceJobWorker
                 End Using
             Catch
             End Try
-            For Each kind In SilaServiceJobRepository.ReadKinds(connection)
+            For Each kind In VelratoServiceJobRepository.ReadKinds(connection)
                 ' Only enabled kinds with an interval are enqueued automatically, and only
                 ' inside their allowed hours.
-                If kind.Enabled AndAlso kind.IntervalMinutes.HasValue AndAlso SilaServiceJobKinds.IsScheduledDue(kind.IntervalMinutes, kind.LastRunUtc, nowUtc) AndAlso SilaServiceJobKinds.InAllowedWindow(kind.AllowedHourFrom, kind.AllowedHourTo, hour) Then
-                    SilaServiceJobRepository.Enqueue(connection, kind.Kind, "", Nothing, 5, Nothing, SilaMainDeviceIdentity.MachineName)
+                If kind.Enabled AndAlso kind.IntervalMinutes.HasValue AndAlso VelratoServiceJobKinds.IsScheduledDue(kind.IntervalMinutes, kind.LastRunUtc, nowUtc) AndAlso VelratoServiceJobKinds.InAllowedWindow(kind.AllowedHourFrom, kind.AllowedHourTo, hour) Then
+                    VelratoServiceJobRepository.Enqueue(connection, kind.Kind, "", Nothing, 5, Nothing, SilaMainDeviceIdentity.MachineName)
                 End If
             Next
 
@@ -150,8 +150,8 @@ Public NotInheritable Class SilaServiceJobWorker
             For slot = 1 To BatchSize
                 ' Checked before each claim so a stopped worker never claims another job.
                 token.ThrowIfCancellationRequested()
-                SilaServiceJobRepository.Heartbeat(connection, workerID, StatusLine())
-                Dim job = SilaServiceJobRepository.TryClaimNext(connection, SilaMainDeviceIdentity.MachineName, JobLeaseMinutes)
+                VelratoServiceJobRepository.Heartbeat(connection, workerID, StatusLine())
+                Dim job = VelratoServiceJobRepository.TryClaimNext(connection, SilaMainDeviceIdentity.MachineName, JobLeaseMinutes)
                 If job Is Nothing Then Exit For
                 Dim watch = System.Diagnostics.Stopwatch.StartNew()
                 Dim outcome As SilaServiceJobOutcome
@@ -166,27 +166,27 @@ Public NotInheritable Class SilaServiceJobWorker
                 ' kind is still marked as run below.
                 If job.LeaseToken.HasValue Then
                     If outcome.Success Then
-                        SilaServiceJobRepository.Complete(connection, job.JobID, job.LeaseToken.Value, outcome.ResultCode, outcome.ResultText, outcome.RowsAffected, elapsed)
-                        LastState = "تمت: " & SilaServiceJobKinds.ArabicCaption(job.Kind)
+                        VelratoServiceJobRepository.Complete(connection, job.JobID, job.LeaseToken.Value, outcome.ResultCode, outcome.ResultText, outcome.RowsAffected, elapsed)
+                        LastState = "تمت: " & VelratoServiceJobKinds.ArabicCaption(job.Kind)
                     Else
-                        SilaServiceJobRepository.Fail(connection, job.JobID, job.LeaseToken.Value, outcome.ResultText, elapsed)
-                        LastState = "فشلت: " & SilaServiceJobKinds.ArabicCaption(job.Kind)
+                        VelratoServiceJobRepository.Fail(connection, job.JobID, job.LeaseToken.Value, outcome.ResultText, elapsed)
+                        LastState = "فشلت: " & VelratoServiceJobKinds.ArabicCaption(job.Kind)
                     End If
                 End If
                 ' The kind's last-run note is updated after every claimed job, whether it
                 ' succeeded or failed.
-                SilaServiceJobRepository.MarkKindRun(connection, job.Kind, If(outcome.Success, "تم: ", "تعذر: ") & outcome.ResultText)
+                VelratoServiceJobRepository.MarkKindRun(connection, job.Kind, If(outcome.Success, "تم: ", "تعذر: ") & outcome.ResultText)
                 processed += 1
             Next
             If processed = 0 Then LastState = "يعمل عامل المهام؛ لا مهام جديدة"
-            SilaServiceJobRepository.Heartbeat(connection, workerID, StatusLine())
+            VelratoServiceJobRepository.Heartbeat(connection, workerID, StatusLine())
             ' A full batch suggests more work is waiting, so the next tick comes after 1
             ' second instead of 3.
             Return If(processed >= BatchSize, BusyWaitSeconds, IdlePollSeconds)
         Finally
             ' Released even on error or cancellation so the lease does not block other
             ' machines until it expires.
-            SilaServiceJobRepository.ReleaseWorkerLease(connection, workerID)
+            VelratoServiceJobRepository.ReleaseWorkerLease(connection, workerID)
         End Try
     End Function
 
@@ -202,8 +202,8 @@ Public NotInheritable Class SilaServiceJobWorker
         Do While Not work.Wait(TimeSpan.FromSeconds(60))
             ' On cancellation this throws without waiting for the job task to finish.
             token.ThrowIfCancellationRequested()
-            If job.LeaseToken.HasValue Then SilaServiceJobRepository.Renew(connection, job.JobID, job.LeaseToken.Value, JobLeaseMinutes)
-            SilaServiceJobRepository.Heartbeat(connection, lease, StatusLine())
+            If job.LeaseToken.HasValue Then VelratoServiceJobRepository.Renew(connection, job.JobID, job.LeaseToken.Value, JobLeaseMinutes)
+            VelratoServiceJobRepository.Heartbeat(connection, lease, StatusLine())
         Loop
         ' Execute catches its own exceptions, so Result normally yields an outcome rather than
         ' throwing.

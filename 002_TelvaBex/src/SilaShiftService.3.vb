@@ -15,7 +15,7 @@ Partial Public Module SilaShiftService
 
         If OBJ IsNot Nothing AndAlso OBJ.SQLconn IsNot Nothing AndAlso OBJ.SQLconn.ConnectionString <> "" Then
             ' This check is skipped when there is no connection string.
-            If SilaInvoiceApprovalLedger.PendingCount(OBJ.SQLconn.ConnectionString) > 0 OrElse SilaInvoiceApprovalLedger.HasUnacknowledgedFailure(OBJ.SQLconn.ConnectionString) Then
+            If VelratoInvoiceApprovalLedger.PendingCount(OBJ.SQLconn.ConnectionString) > 0 OrElse VelratoInvoiceApprovalLedger.HasUnacknowledgedFailure(OBJ.SQLconn.ConnectionString) Then
                 message = "توجد فواتير قيد الاعتماد أو لم تُعتمد. راجعها أولًا."
                 Return False
             End If
@@ -166,7 +166,7 @@ Partial Public Module SilaShiftService
         Dim currentShiftID As Long
 
         If OBJ IsNot Nothing AndAlso OBJ.SQLconn IsNot Nothing AndAlso OBJ.SQLconn.ConnectionString <> "" Then
-            If SilaInvoiceApprovalLedger.PendingCount(OBJ.SQLconn.ConnectionString) > 0 OrElse SilaInvoiceApprovalLedger.HasUnacknowledgedFailure(OBJ.SQLconn.ConnectionString) Then
+            If VelratoInvoiceApprovalLedger.PendingCount(OBJ.SQLconn.ConnectionString) > 0 OrElse VelratoInvoiceApprovalLedger.HasUnacknowledgedFailure(OBJ.SQLconn.ConnectionString) Then
                 message = "توجد فواتير قيد الاعتماد أو لم تُعتمد. راجعها أولًا."
                 Return False
             End If

@@ -68,8 +68,8 @@ Public NotInheritable Class SilaSlabBarcodeService
 
         Dim itemNameText As String = (If(itemName, String.Empty)).Trim()
         Dim packText As String = (If(record.Pack, String.Empty)).Trim()
-        Dim lengthValue As Decimal = SilaSlabAreaLogic.ToMeters(record.LengthMeters)
-        Dim widthValue As Decimal = SilaSlabAreaLogic.ToMeters(record.WidthMeters)
+        Dim lengthValue As Decimal = VelratoSlabAreaLogic.ToMeters(record.LengthMeters)
+        Dim widthValue As Decimal = VelratoSlabAreaLogic.ToMeters(record.WidthMeters)
         Dim thicknessValue As Decimal = record.ThicknessMeters
         Dim cysarexHistoryText As String = BuildCysarexHistoryText(lengthValue, widthValue, thicknessValue, packText)
         Try
@@ -206,9 +206,9 @@ Public NotInheritable Class SilaSlabBarcodeService
         End If
 
         Dim itemNameText As String = (If(itemName, String.Empty)).Trim()
-        Dim lengthValue As Decimal = SilaSlabAreaLogic.ToMeters(lengthMeters)
-        Dim widthValue As Decimal = SilaSlabAreaLogic.ToMeters(widthMeters)
-        Dim thicknessValue As Decimal = SilaSlabAreaLogic.ToMeters(thicknessMeters)
+        Dim lengthValue As Decimal = VelratoSlabAreaLogic.ToMeters(lengthMeters)
+        Dim widthValue As Decimal = VelratoSlabAreaLogic.ToMeters(widthMeters)
+        Dim thicknessValue As Decimal = VelratoSlabAreaLogic.ToMeters(thicknessMeters)
         Dim insertedBarcodes As New List(Of String)()
         Dim usedPackAsBarcodeCount As Integer = 0
         Try
@@ -251,7 +251,7 @@ Public NotInheritable Class SilaSlabBarcodeService
                         ' and sees the rows inserted earlier in the loop, so each slab gets a
                         ' higher sub-number.
                         Dim [sub] As Integer = NextSlabSequence(connection, transaction, itemId)
-                        Dim generatedCode As String = SilaSlabAreaLogic.BuildSlabBarcode(itemId, lengthValue, widthValue, thicknessValue, [sub])
+                        Dim generatedCode As String = VelratoSlabAreaLogic.BuildSlabBarcode(itemId, lengthValue, widthValue, thicknessValue, [sub])
 
                         Dim tries As Integer = 0
                         ' Probes at most MaxCodeSearchTries (50) successive sub-numbers. A
@@ -260,7 +260,7 @@ Public NotInheritable Class SilaSlabBarcodeService
                         While tries < MaxCodeSearchTries AndAlso SlabCodeInUse(connection, transaction, generatedCode)
                             [sub] += 1
                             tries += 1
-                            generatedCode = SilaSlabAreaLogic.BuildSlabBarcode(itemId, lengthValue, widthValue, thicknessValue, [sub])
+                            generatedCode = VelratoSlabAreaLogic.BuildSlabBarcode(itemId, lengthValue, widthValue, thicknessValue, [sub])
                         End While
                         ' Checked again because the loop can stop at the try limit with the
                         ' last candidate still taken. Such a slab is skipped and counted; the
@@ -424,7 +424,7 @@ Public NotInheritable Class SilaSlabBarcodeService
                         ' Runs in the same transaction, so the default barcode and the
                         ' sub-pack cleanup commit or roll back together with the delete.
                         RefreshDefaultItemBarcode(connection, transaction, itemId)
-                        SilaSlabSubPacks.DissolveSingletons(connection, transaction, itemId)
+                        VelratoSlabSubPacks.DissolveSingletons(connection, transaction, itemId)
                         transaction.Commit()
                     End If
                 End Using
@@ -509,7 +509,7 @@ Public NotInheritable Class SilaSlabBarcodeService
 
             ' When the sub-pack model is not ready, an empty SubPackCode column keeps the
             ' schema the same either way.
-            Dim selectPrefix As String = If(SilaSlabSubPacks.IsReady(connection, Nothing), "ISNULL(b.SubPackCode,N'') AS SubPackCode, ", "CONVERT(nvarchar(400),N'') AS SubPackCode, ")
+            Dim selectPrefix As String = If(VelratoSlabSubPacks.IsReady(connection, Nothing), "ISNULL(b.SubPackCode,N'') AS SubPackCode, ", "CONVERT(nvarchar(400),N'') AS SubPackCode, ")
             Dim selectSql As String = "SELECT b.BarcodeID, b.ItemID, b.BarcodeUnitID, b.ItemBarcode, b.Alhozma, b.Altol, b.Alard, b.Alertefa, ISNULL(b.BarcodeSale,0) AS BarcodeSale, " &
                 "CASE WHEN ISNULL(b.BarcodeSale,0)=1 THEN N'مباع' ELSE N'غير مباع' END AS BarcodeSaleStatus, " & selectPrefix & "u.UnitName AS BarcodeUnitName " &
                 "FROM dbo.TblBarcode b LEFT JOIN dbo.TblUnity u ON u.UnitID=b.BarcodeUnitID " &
@@ -529,7 +529,7 @@ Public NotInheritable Class SilaSlabBarcodeService
             For Each row As DataRow In table.Rows
                 Dim lengthValue As Decimal = If(row.IsNull("Altol"), 0D, CDec(row("Altol")))
                 Dim widthValue As Decimal = If(row.IsNull("Alard"), 0D, CDec(row("Alard")))
-                row("AreaSquareMeters") = SilaSlabAreaLogic.Area(lengthValue, widthValue)
+                row("AreaSquareMeters") = VelratoSlabAreaLogic.Area(lengthValue, widthValue)
             Next
         End Using
         Return table
@@ -542,10 +542,10 @@ Public NotInheritable Class SilaSlabBarcodeService
     Public Shared Function LoadItemStatement(itemId As Long) As VelratoSlabItemStatement
         Dim itemCode As String = String.Empty
         Dim itemName As String = String.Empty
-        Dim rows As New List(Of SilaSlabStatementRow)()
+        Dim rows As New List(Of VelratoSlabStatementRow)()
         Dim connectionString As String = CurrentConnectionString()
         ' Build is still called, with an empty code, an empty name and no rows.
-        If itemId <= 0 OrElse connectionString.Length = 0 Then Return SilaSlabAreaLogic.Build(itemId, itemCode, itemName, rows)
+        If itemId <= 0 OrElse connectionString.Length = 0 Then Return VelratoSlabAreaLogic.Build(itemId, itemCode, itemName, rows)
         Using connection As New SqlConnection(connectionString)
             connection.Open()
             Using command As New SqlCommand("SELECT ItemCode, ItemName FROM dbo.TblItem WHERE ItemID=@item", connection)
@@ -571,7 +571,7 @@ Public NotInheritable Class SilaSlabBarcodeService
                     adapter.Fill(linesTable)
                 End Using
                 For Each row As DataRow In linesTable.Rows
-                    rows.Add(New SilaSlabStatementRow With {
+                    rows.Add(New VelratoSlabStatementRow With {
                         .BarcodeID = CLng(row("BarcodeID")),
                         .ItemBarcode = Convert.ToString(row("ItemBarcode")),
                         .Pack = Convert.ToString(row("Alhozma")),
@@ -582,7 +582,7 @@ Public NotInheritable Class SilaSlabBarcodeService
                 Next
             End Using
         End Using
-        Return SilaSlabAreaLogic.Build(itemId, itemCode, itemName, rows)
+        Return VelratoSlabAreaLogic.Build(itemId, itemCode, itemName, rows)
     End Function
 
     ''' <summary>Item header (code, name, default unit).</summary>

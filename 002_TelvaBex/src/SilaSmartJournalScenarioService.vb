@@ -79,7 +79,7 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
         ' cannot be replayed to build a second draft.
         SilaAiSessionStore.RemovePendingPlan(sessionId)
         Dim proposal = BuildResolvedBadDebtProposal(chatId, If(draft.OriginalText, ""), New List(Of SilaSmartJournalAccountCandidate) From {picked}, draft.UseAllowance, New List(Of String)(), logContext)
-        Return SilaJournalEntryService.StartAdvisorDraft(chatId, proposal.Draft, proposal.AdviceText, proposal.AdviceOnly, logContext)
+        Return VelratoJournalEntryService.StartAdvisorDraft(chatId, proposal.Draft, proposal.AdviceText, proposal.AdviceOnly, logContext)
     End Function
 
     Public Shared Function TryResumePendingText(chatId As Long, userText As String, logContext As SilaAiLogContext, ByRef result As SilaProcessResult) As Boolean
@@ -322,7 +322,7 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
         Dim balancedCandidates = matches.FindAll(Function(item) item IsNot Nothing AndAlso item.Balance > 0.001D)
         If balancedCandidates.Count = 1 Then
             Dim proposal = BuildResolvedBadDebtProposal(chatId, originalText, balancedCandidates, useAllowance, New List(Of String)(), logContext)
-            Return SilaJournalEntryService.StartAdvisorDraft(chatId, proposal.Draft, proposal.AdviceText, proposal.AdviceOnly, logContext)
+            Return VelratoJournalEntryService.StartAdvisorDraft(chatId, proposal.Draft, proposal.AdviceText, proposal.AdviceOnly, logContext)
         End If
 
         Dim options = BuildBadDebtAccountOptions(matches)
@@ -376,10 +376,10 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
                 ' ProcessCallback splits: prefix, session id, step and account id. With a
                 ' 12-character session id and an int id it stays well under Telegram's 64-byte
                 ' callback_data limit.
-                rows.Add(New Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton() {SilaTelegramInlinePicker.BuildCallbackButton(text, "smjbd|" & sessionId & "|acct|" & optionItem.EntityId.ToString(CultureInfo.InvariantCulture), logContext)})
+                rows.Add(New Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton() {VelratoTelegramInlinePicker.BuildCallbackButton(text, "smjbd|" & sessionId & "|acct|" & optionItem.EntityId.ToString(CultureInfo.InvariantCulture), logContext)})
             Next
         End If
-        rows.Add(New Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton() {SilaTelegramInlinePicker.BuildCallbackButton("إلغاء", "smjbd|" & sessionId & "|cancel|0", logContext)})
+        rows.Add(New Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton() {VelratoTelegramInlinePicker.BuildCallbackButton("إلغاء", "smjbd|" & sessionId & "|cancel|0", logContext)})
         Return New Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup(rows)
     End Function
 
@@ -483,7 +483,7 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
     End Function
 
     Private Shared Function ExtractBadDebtAccountNames(text As String) As List(Of String)
-        Dim cleaned = SilaCanonicalTerms.NormalizeArabic(If(text, ""))
+        Dim cleaned = VelratoCanonicalTerms.NormalizeArabic(If(text, ""))
         cleaned = NormalizeDigits(cleaned)
         ' Numbers are stripped before names are extracted, so amounts in the text never become
         ' account names.
@@ -677,7 +677,7 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
         If name = query OrElse num = query Then score = 120D
         If name.StartsWith(query) Then score = Math.Max(score, 100D)
         If name.Contains(query) Then score = Math.Max(score, 82D)
-        score = Math.Max(score, SilaCanonicalTerms.SimilarityScore(query, name) * 90D)
+        score = Math.Max(score, VelratoCanonicalTerms.SimilarityScore(query, name) * 90D)
         Dim path = NormalizeForMatch(candidate.HierarchyPath)
         For Each groupTerm In groupTerms
             If path.Contains(NormalizeForMatch(groupTerm)) Then
@@ -786,7 +786,7 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
     End Function
 
     Private Shared Function NormalizeForMatch(text As String) As String
-        Dim value = SilaCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
+        Dim value = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
         ' Alef forms, taa marbuta and alef maqsura are folded so common spelling variants compare
         ' equal.
         value = value.Replace("أ", "ا").Replace("إ", "ا").Replace("آ", "ا").Replace("ة", "ه").Replace("ى", "ي")

@@ -145,7 +145,7 @@ Public NotInheritable Class SilaSqlAggregateBuilder
             sql2.AppendLine("  CAST(ISNULL(SUM(profitLine.SalesBase), 0) AS DECIMAL(38,4)) AS [إجمالي المبيعات قبل الخصم]")
             sql2.AppendLine("FROM TblFatora f")
             sql2.AppendLine(SilaSqlJoinBuilder.BuildSalesFatoraHarakaJoin(logContext))
-            sql2.AppendLine(SilaInvoiceProfitCalculationService.BuildSalesLineAllocationApply("f", "h", "profitLine"))
+            sql2.AppendLine(VelratoInvoiceProfitCalculationService.BuildSalesLineAllocationApply("f", "h", "profitLine"))
             ' The LEFT JOIN keeps invoices with no matching tree row, and these are labelled with
             ' the placeholder name.
             sql2.AppendLine("LEFT JOIN TblTree t ON f.TreeID = t.TreeID")
@@ -165,7 +165,7 @@ Public NotInheritable Class SilaSqlAggregateBuilder
         sql.AppendLine("  CAST(ISNULL(SUM(profitLine.SalesBase), 0) AS DECIMAL(38,4)) AS [إجمالي المبيعات قبل الخصم]")
         sql.AppendLine("FROM TblFatora f")
         sql.AppendLine(SilaSqlJoinBuilder.BuildSalesFatoraHarakaJoin(logContext))
-        sql.AppendLine(SilaInvoiceProfitCalculationService.BuildSalesLineAllocationApply("f", "h", "profitLine"))
+        sql.AppendLine(VelratoInvoiceProfitCalculationService.BuildSalesLineAllocationApply("f", "h", "profitLine"))
         sql.Append(SilaSqlFilterBuilder.RenderWhereClause(conditions))
         Return sql.ToString().TrimEnd()
     End Function
@@ -731,7 +731,7 @@ Public NotInheritable Class SilaSqlAggregateBuilder
         Dim rawValue As String = (If(filterItem.Value, "")).Trim()
         If rawValue = "" Then Return ""
 
-        Return columnExpression & " = N'" & SilaCanonicalTerms.EscapeSqlLikeValue(rawValue) & "'"
+        Return columnExpression & " = N'" & VelratoCanonicalTerms.EscapeSqlLikeValue(rawValue) & "'"
     End Function
 
     Private Shared Function BuildCustomerTreeScopePredicate(treeAlias As String) As String
@@ -803,7 +803,7 @@ Public NotInheritable Class SilaSqlAggregateBuilder
         Dim rawValue As String = (If(filterItem.Value, "")).Trim()
         If rawValue = "" Then Return
 
-        conditions.Add(columnExpression & " " & operatorText & " N'" & SilaCanonicalTerms.EscapeSqlLikeValue(rawValue) & "'")
+        conditions.Add(columnExpression & " " & operatorText & " N'" & VelratoCanonicalTerms.EscapeSqlLikeValue(rawValue) & "'")
     End Sub
 
     Private Shared Function NormalizeComparisonOperator(operatorValue As String) As String

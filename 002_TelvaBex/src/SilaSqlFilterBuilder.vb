@@ -145,7 +145,7 @@ Public NotInheritable Class SilaSqlFilterBuilder
             Dim documentTypeDecimal As Decimal = 0D
             If Decimal.TryParse(documentTypeValue, NumberStyles.Any, CultureInfo.InvariantCulture, documentTypeDecimal) Then conditions.Add(sheetAlias & ".DocumentType = " & Decimal.Truncate(documentTypeDecimal).ToString(CultureInfo.InvariantCulture))
         Else
-            conditions.Add(sheetAlias & ".DocumentType NOT IN (" & SilaInventoryMovementSemantics.GetExcludedDocumentTypesSqlList() & ")")
+            conditions.Add(sheetAlias & ".DocumentType NOT IN (" & VelratoInventoryMovementSemantics.GetExcludedDocumentTypesSqlList() & ")")
         End If
 
         Dim sheetIdValue = GetFilterValue(plan, "sheet_id")
@@ -211,7 +211,7 @@ Public NotInheritable Class SilaSqlFilterBuilder
             Dim documentTypeDecimal As Decimal = 0D
             If Decimal.TryParse(documentTypeValue, NumberStyles.Any, CultureInfo.InvariantCulture, documentTypeDecimal) Then conditions.Add(sheetAlias & ".DocumentType = " & Decimal.Truncate(documentTypeDecimal).ToString(CultureInfo.InvariantCulture))
         Else
-            conditions.Add(sheetAlias & ".DocumentType NOT IN (" & SilaInventoryMovementSemantics.GetExcludedDocumentTypesSqlList() & ")")
+            conditions.Add(sheetAlias & ".DocumentType NOT IN (" & VelratoInventoryMovementSemantics.GetExcludedDocumentTypesSqlList() & ")")
         End If
 
         Dim sheetIdValue = GetFilterValue(plan, "sheet_id")
@@ -302,7 +302,7 @@ Public NotInheritable Class SilaSqlFilterBuilder
     Private Shared Sub AppendNameLookupCondition(conditions As List(Of String), targetExpression As String, tableName As String, idColumn As String, nameColumn As String, rawText As String)
         If conditions Is Nothing Then Exit Sub
         Dim searchText = (If(rawText, "")).Trim()
-        If searchText <> "" Then conditions.Add(targetExpression & " IN (SELECT " & idColumn & " FROM " & tableName & " WHERE " & nameColumn & " LIKE N'%" & SilaCanonicalTerms.EscapeSqlLikeValue(searchText) & "%')")
+        If searchText <> "" Then conditions.Add(targetExpression & " IN (SELECT " & idColumn & " FROM " & tableName & " WHERE " & nameColumn & " LIKE N'%" & VelratoCanonicalTerms.EscapeSqlLikeValue(searchText) & "%')")
     End Sub
 
     ''' <summary>
@@ -437,7 +437,7 @@ Public NotInheritable Class SilaSqlFilterBuilder
         If receiptNoValue <> "" AndAlso Decimal.TryParse(receiptNoValue, NumberStyles.Any, CultureInfo.InvariantCulture, receiptNoDecimal) Then
             conditions.Add(prefix & "DocumentNo = " & Decimal.Truncate(receiptNoDecimal).ToString(CultureInfo.InvariantCulture))
         ElseIf receiptNoValue <> "" Then
-            conditions.Add(prefix & "DocumentNo = N'" & SilaCanonicalTerms.EscapeSqlLikeValue(receiptNoValue) & "'")
+            conditions.Add(prefix & "DocumentNo = N'" & VelratoCanonicalTerms.EscapeSqlLikeValue(receiptNoValue) & "'")
         End If
 
         If plan IsNot Nothing AndAlso plan.Entities IsNot Nothing AndAlso plan.Entities.Account IsNot Nothing AndAlso plan.Entities.Account.Id.HasValue AndAlso plan.Entities.Account.Id.Value > 0 Then
@@ -459,7 +459,7 @@ Public NotInheritable Class SilaSqlFilterBuilder
         ' centre has that name, the subquery yields NULL and no receipt passes.
         Dim treeCostNameValue = GetFilterValue(plan, "tree_cost_name")
         If treeCostNameValue <> "" Then
-            Dim treeCostNameEscaped = SilaCanonicalTerms.EscapeSqlLikeValue(treeCostNameValue)
+            Dim treeCostNameEscaped = VelratoCanonicalTerms.EscapeSqlLikeValue(treeCostNameValue)
             conditions.Add(prefix & "TreeCostID = (SELECT TOP 1 TreeCostID FROM TblTreeCost WHERE TreeCostName = N'" & treeCostNameEscaped & "')")
         Else
             Dim treeCostIdValue = GetFilterValue(plan, "tree_cost_id")
@@ -570,7 +570,7 @@ Public NotInheritable Class SilaSqlFilterBuilder
 
         Dim invoiceDocumentNoValue = GetFilterValue(plan, "invoice_document_no")
         If invoiceDocumentNoValue <> "" Then
-            conditions.Add(prefix & "DocumentNo = N'" & SilaCanonicalTerms.EscapeSqlLikeValue(invoiceDocumentNoValue) & "'")
+            conditions.Add(prefix & "DocumentNo = N'" & VelratoCanonicalTerms.EscapeSqlLikeValue(invoiceDocumentNoValue) & "'")
         End If
 
         Dim invoiceIdFromValue = GetFilterValue(plan, "invoice_id_from")
@@ -618,7 +618,7 @@ Public NotInheritable Class SilaSqlFilterBuilder
 
         Dim shippingCompanyNameValue = GetFilterValue(plan, "shipping_company_name")
         If shippingCompanyNameValue <> "" Then
-            Dim shippingCompanyNameEscaped = SilaCanonicalTerms.EscapeSqlLikeValue(shippingCompanyNameValue)
+            Dim shippingCompanyNameEscaped = VelratoCanonicalTerms.EscapeSqlLikeValue(shippingCompanyNameValue)
             ' The shipping company is matched by substring, and deleted companies are excluded.
             Dim shippingCompanyCondition As String = prefix & "ShippingComID IN (SELECT ShippingComID FROM TblShippingCompany WHERE ISNULL(Del, 0) <> 1 AND ShippingComName LIKE N'%" & shippingCompanyNameEscaped & "%')"
             conditions.Add(shippingCompanyCondition)
@@ -804,7 +804,7 @@ Public NotInheritable Class SilaSqlFilterBuilder
             Dim itemNameConditions As New List(Of String)()
             For Each itemNameTerm In itemNameTerms
                 If String.IsNullOrWhiteSpace(itemNameTerm) Then Continue For
-                Dim itemNameEscapedPart = SilaCanonicalTerms.EscapeSqlLikeValue(itemNameTerm.Trim())
+                Dim itemNameEscapedPart = VelratoCanonicalTerms.EscapeSqlLikeValue(itemNameTerm.Trim())
                 If itemNameEscapedPart <> "" Then itemNameConditions.Add(columnExpression & If(safeOperator = "contains", " LIKE N'%" & itemNameEscapedPart & "%'", " NOT LIKE N'%" & itemNameEscapedPart & "%'"))
             Next
             If itemNameConditions.Count > 0 Then
@@ -812,7 +812,7 @@ Public NotInheritable Class SilaSqlFilterBuilder
                 Exit Sub
             End If
         End If
-        Dim escaped = SilaCanonicalTerms.EscapeSqlLikeValue(rawValue)
+        Dim escaped = VelratoCanonicalTerms.EscapeSqlLikeValue(rawValue)
         If safeOperator = "contains" Then conditions.Add(columnExpression & " LIKE N'%" & escaped & "%'")
         If safeOperator = "not_contains" Then conditions.Add(columnExpression & " NOT LIKE N'%" & escaped & "%'")
         If safeOperator = "starts_with" Then conditions.Add(columnExpression & " LIKE N'" & escaped & "%'")
@@ -838,7 +838,7 @@ Public NotInheritable Class SilaSqlFilterBuilder
         ' become "Food / Drinks" before the value is matched against FullPath.
         rawValue = Regex.Replace(rawValue, "\s*[\\/]\s*", " / ")
 
-        Dim escaped = SilaCanonicalTerms.EscapeSqlLikeValue(rawValue)
+        Dim escaped = VelratoCanonicalTerms.EscapeSqlLikeValue(rawValue)
         Dim safeOperator = NormalizeComparisonOperator(filterItem.Operator)
         Dim matchCondition As String
         If safeOperator = "contains" OrElse safeOperator = "not_contains" Then

@@ -12,7 +12,7 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
                 Case "tree_cost_id"
                     AppendIntegerEquals(conditions, "a.TreeCostID", value)
                 Case "tree_cost_name"
-                    conditions.Add("a.TreeCostID IN (SELECT TreeCostID FROM TblTreeCost WHERE TreeCostName LIKE N'%" & SilaCanonicalTerms.EscapeSqlLikeValue(value) & "%')")
+                    conditions.Add("a.TreeCostID IN (SELECT TreeCostID FROM TblTreeCost WHERE TreeCostName LIKE N'%" & VelratoCanonicalTerms.EscapeSqlLikeValue(value) & "%')")
                 Case "item_id"
                     AppendIntegerEquals(conditions, "h.ItemID", value)
                 Case "item_name"
@@ -30,10 +30,10 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
                 Case "mandob_id"
                     AppendIntegerEquals(conditions, "a.TreeID_Mandob", value)
                 Case "mandob_name"
-                    Dim escapedValue = SilaCanonicalTerms.EscapeSqlLikeValue(value)
+                    Dim escapedValue = VelratoCanonicalTerms.EscapeSqlLikeValue(value)
                     conditions.Add("a.TreeID_Mandob IN (SELECT TreeID FROM TblTree WHERE TreeName LIKE N'%" & escapedValue & "%' OR TreeNum LIKE N'%" & escapedValue & "%')")
                 Case "shipping_company_name"
-                    Dim escapedValue = SilaCanonicalTerms.EscapeSqlLikeValue(value)
+                    Dim escapedValue = VelratoCanonicalTerms.EscapeSqlLikeValue(value)
                     conditions.Add("a.ShippingComID IN (SELECT ShippingComID FROM TblShippingCompany WHERE ISNULL(Del, 0) <> 1 AND ShippingComName LIKE N'%" & escapedValue & "%')")
                 Case "shipping_company_id"
                     AppendIntegerEquals(conditions, "a.ShippingComID", value)
@@ -94,8 +94,8 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
             Next
         End If
 
-        Dim userText = SilaCanonicalTerms.NormalizeArabic(If(plan.UserText, "")).ToLowerInvariant()
-        Return SilaCanonicalTerms.ContainsAny(userText, New String() {U2(&H62D, &H635, &H629), U2(&H635, &H644, &H627, &H62D, &H64A, &H629), U2(&H627, &H644, &H635, &H644, &H627, &H62D, &H64A, &H629), U2(&H62A, &H627, &H631, &H64A, &H62E, &H20, &H627, &H644, &H635, &H644, &H627, &H62D, &H64A, &H629), U2(&H62A, &H627, &H631, &H64A, &H62E, &H20, &H627, &H646, &H62A, &H647, &H627, &H621, &H20, &H627, &H644, &H635, &H644, &H627, &H62D, &H64A, &H629), "expiry", "expiration"})
+        Dim userText = VelratoCanonicalTerms.NormalizeArabic(If(plan.UserText, "")).ToLowerInvariant()
+        Return VelratoCanonicalTerms.ContainsAny(userText, New String() {U2(&H62D, &H635, &H629), U2(&H635, &H644, &H627, &H62D, &H64A, &H629), U2(&H627, &H644, &H635, &H644, &H627, &H62D, &H64A, &H629), U2(&H62A, &H627, &H631, &H64A, &H62E, &H20, &H627, &H644, &H635, &H644, &H627, &H62D, &H64A, &H629), U2(&H62A, &H627, &H631, &H64A, &H62E, &H20, &H627, &H646, &H62A, &H647, &H627, &H621, &H20, &H627, &H644, &H635, &H644, &H627, &H62D, &H64A, &H629), "expiry", "expiration"})
     End Function
 
     Private Shared Function BuildInventoryValueSourceConditions(plan As SilaQueryPlan, useSlahiaSource As Boolean) As List(Of String)
@@ -217,7 +217,7 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
     Private Shared Sub AppendLikeCondition(conditions As List(Of String), sqlExpression As String, filterItem As VelratoPlanFilter)
         Dim value = (If(filterItem.Value, "")).Trim()
         If value = "" Then Return
-        conditions.Add(sqlExpression & " LIKE N'%" & SilaCanonicalTerms.EscapeSqlLikeValue(value) & "%'")
+        conditions.Add(sqlExpression & " LIKE N'%" & VelratoCanonicalTerms.EscapeSqlLikeValue(value) & "%'")
     End Sub
 
     Private Shared Sub AppendLikeOrEqualsCondition(conditions As List(Of String), sqlExpression As String, filterItem As VelratoPlanFilter)
@@ -226,9 +226,9 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
 
         Dim operatorValue = (If(filterItem.[Operator], "")).Trim().ToLowerInvariant()
         If operatorValue = "contains" OrElse operatorValue = "like" Then
-            conditions.Add(sqlExpression & " LIKE N'%" & SilaCanonicalTerms.EscapeSqlLikeValue(value) & "%'")
+            conditions.Add(sqlExpression & " LIKE N'%" & VelratoCanonicalTerms.EscapeSqlLikeValue(value) & "%'")
         Else
-            conditions.Add(sqlExpression & " = N'" & SilaCanonicalTerms.EscapeSqlLikeValue(value) & "'")
+            conditions.Add(sqlExpression & " = N'" & VelratoCanonicalTerms.EscapeSqlLikeValue(value) & "'")
         End If
     End Sub
 

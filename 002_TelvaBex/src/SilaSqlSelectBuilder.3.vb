@@ -171,11 +171,11 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
         ' The margin apply below takes "nativeCommission" as an input, so this commission
         ' apply is added whenever profit is requested, not only for mandob_value, and it must
         ' come before the margin join.
-        If ContainsIgnoreCase(columns, "mandob_value") OrElse ContainsIgnoreCase(columns, "invoice_profit") Then AddJoin(joins, SilaInvoiceProfitCalculationService.BuildCommissionApply("a", "nativeCommission"))
+        If ContainsIgnoreCase(columns, "mandob_value") OrElse ContainsIgnoreCase(columns, "invoice_profit") Then AddJoin(joins, VelratoInvoiceProfitCalculationService.BuildCommissionApply("a", "nativeCommission"))
         ' Checked again here because this method may receive a column list that was not built
         ' with the same includeProfit value.
         If includeProfit AndAlso ContainsIgnoreCase(columns, "invoice_profit") Then
-            AddJoin(joins, SilaInvoiceProfitCalculationService.BuildInvoiceMarginApply("a", "nativeMargin", "nativeCommission"))
+            AddJoin(joins, VelratoInvoiceProfitCalculationService.BuildInvoiceMarginApply("a", "nativeMargin", "nativeCommission"))
         End If
         Return joins
     End Function

@@ -66,7 +66,7 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
     End Function
 
     Private Shared Function BuildInventoryAnalyticsOrderBy(plan As SilaQueryPlan, measure As String) As String
-        Dim normalizedText = SilaCanonicalTerms.NormalizeArabic(If(plan Is Nothing, "", plan.UserText)).ToLowerInvariant()
+        Dim normalizedText = VelratoCanonicalTerms.NormalizeArabic(If(plan Is Nothing, "", plan.UserText)).ToLowerInvariant()
         Dim op = If(measure, "").Trim().ToLowerInvariant()
 
         Select Case op
@@ -83,7 +83,7 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
                 Return "ISNULL(i.ItemMelsavel, 0) ASC, i.ItemName ASC"
 
             Case "item_profitability"
-                If SilaCanonicalTerms.ContainsAny(normalizedText, New String() {"الأقل ربحا", "الاقل ربحا", "أقل ربحا", "اقل ربحا"}) Then
+                If VelratoCanonicalTerms.ContainsAny(normalizedText, New String() {"الأقل ربحا", "الاقل ربحا", "أقل ربحا", "اقل ربحا"}) Then
                     Return "ISNULL(sa.ProfitValue, 0) ASC, i.ItemName ASC"
                 End If
 
@@ -148,7 +148,7 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
         Dim outerConditions = BuildJournalMovementWhere(plan, "a", "b", True)
         Dim openingConditions = BuildJournalMovementWhere(plan, "z", "y", False)
         If plan IsNot Nothing AndAlso plan.DateRange IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(plan.DateRange.From) Then
-            openingConditions.Add("CAST(z.DocumentDate AS date) < CAST(N'" & SilaCanonicalTerms.EscapeSqlLikeValue(plan.DateRange.From.Trim()) & "' AS date)")
+            openingConditions.Add("CAST(z.DocumentDate AS date) < CAST(N'" & VelratoCanonicalTerms.EscapeSqlLikeValue(plan.DateRange.From.Trim()) & "' AS date)")
         Else
             openingConditions.Add("1 = 0")
         End If
@@ -225,7 +225,7 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
 
         If includeDateRange AndAlso plan IsNot Nothing AndAlso plan.DateRange IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(plan.DateRange.From) AndAlso Not String.IsNullOrWhiteSpace(plan.DateRange.To) Then
             Dim analyticsDateExpression = "CAST(" & qaidNoValue & ".DocumentDate AS date)"
-            conditions.Add(analyticsDateExpression & " BETWEEN CAST(N'" & SilaCanonicalTerms.EscapeSqlLikeValue(plan.DateRange.From.Trim()) & "' AS date) AND CAST(N'" & SilaCanonicalTerms.EscapeSqlLikeValue(plan.DateRange.To.Trim()) & "' AS date)")
+            conditions.Add(analyticsDateExpression & " BETWEEN CAST(N'" & VelratoCanonicalTerms.EscapeSqlLikeValue(plan.DateRange.From.Trim()) & "' AS date) AND CAST(N'" & VelratoCanonicalTerms.EscapeSqlLikeValue(plan.DateRange.To.Trim()) & "' AS date)")
         End If
 
         AppendJournalIntegerFilter(conditions, qaidValue & ".DocumentType", SilaSqlFilterBuilder.GetFilterValue(plan, "document_type"))
@@ -235,12 +235,12 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
 
         Dim treeCostNameValue = SilaSqlFilterBuilder.GetFilterValue(plan, "tree_cost_name")
         If treeCostNameValue <> "" Then
-            conditions.Add(qaidValue & ".TreeCostID IN (SELECT TreeCostID FROM TblTreeCost WHERE TreeCostName LIKE N'%" & SilaCanonicalTerms.EscapeSqlLikeValue(treeCostNameValue) & "%')")
+            conditions.Add(qaidValue & ".TreeCostID IN (SELECT TreeCostID FROM TblTreeCost WHERE TreeCostName LIKE N'%" & VelratoCanonicalTerms.EscapeSqlLikeValue(treeCostNameValue) & "%')")
         End If
 
         Dim currencyNameValue = SilaSqlFilterBuilder.GetFilterValue(plan, "currency_name")
         If currencyNameValue <> "" Then
-            conditions.Add(qaidValue & ".CurrID IN (SELECT CurrID FROM TblCurrency WHERE CurrName LIKE N'%" & SilaCanonicalTerms.EscapeSqlLikeValue(currencyNameValue) & "%')")
+            conditions.Add(qaidValue & ".CurrID IN (SELECT CurrID FROM TblCurrency WHERE CurrName LIKE N'%" & VelratoCanonicalTerms.EscapeSqlLikeValue(currencyNameValue) & "%')")
         End If
 
         If plan IsNot Nothing AndAlso plan.Entities IsNot Nothing AndAlso plan.Entities.Account IsNot Nothing AndAlso plan.Entities.Account.Id.HasValue AndAlso plan.Entities.Account.Id.Value > 0 Then
@@ -248,7 +248,7 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
         Else
             Dim accountNameValue = SilaSqlFilterBuilder.GetFilterValue(plan, "account_name")
             If accountNameValue <> "" Then
-                conditions.Add(qaidValue & ".TreeID IN (SELECT TreeID FROM TblTree WHERE TreeName LIKE N'%" & SilaCanonicalTerms.EscapeSqlLikeValue(accountNameValue) & "%' OR TreeNum LIKE N'%" & SilaCanonicalTerms.EscapeSqlLikeValue(accountNameValue) & "%')")
+                conditions.Add(qaidValue & ".TreeID IN (SELECT TreeID FROM TblTree WHERE TreeName LIKE N'%" & VelratoCanonicalTerms.EscapeSqlLikeValue(accountNameValue) & "%' OR TreeNum LIKE N'%" & VelratoCanonicalTerms.EscapeSqlLikeValue(accountNameValue) & "%')")
             End If
         End If
 

@@ -19,7 +19,7 @@ Public NotInheritable Class SilaSqlValidator
         SilaAiRuntimeLogger.MarkStage(logContext, "validation")
         SilaSchemaCatalog.EnsureSchemaReferenceLoaded(logContext)
         Try
-            Dim cleanedSql As String = SilaSqlPipeline.CleanModelSql(sql)
+            Dim cleanedSql As String = VelratoSqlPipeline.CleanModelSql(sql)
             If String.IsNullOrWhiteSpace(cleanedSql) Then
                 Throw New Exception("تعذر توليد SQL صالح.")
             End If
@@ -63,7 +63,7 @@ Public NotInheritable Class SilaSqlValidator
             ElseIf IsCustomerScopeAccountPlan(plan) Then
                 maxJoins = 6
             End If
-            Dim safeSql As String = SilaSqlPipeline.PrepareSafeSelectQuery(cleanedSql, allowedObjects, enforcedLimit, maxColumns, maxJoins)
+            Dim safeSql As String = VelratoSqlPipeline.PrepareSafeSelectQuery(cleanedSql, allowedObjects, enforcedLimit, maxColumns, maxJoins)
 
             ' Business rules check the prepared SQL rather than the model's text, so a rewrite
             ' done by the pipeline cannot slip past them.
@@ -82,7 +82,7 @@ Public NotInheritable Class SilaSqlValidator
         If String.IsNullOrWhiteSpace(sql) Then Throw New Exception("SQL فارغ.")
         ValidateAliasRules(sql)
 
-        Dim objects = SilaSqlPipeline.ExtractSqlObjects(sql)
+        Dim objects = VelratoSqlPipeline.ExtractSqlObjects(sql)
         Dim hasMainFatora As Boolean = ContainsObject(objects, "TblFatora")
         Dim hasHaraka As Boolean = ContainsObject(objects, "TblFatoraHaraka")
 
@@ -191,7 +191,7 @@ Public NotInheritable Class SilaSqlValidator
     End Sub
 
     Private Shared Sub AuditSchemaWhitelist(sql As String, logContext As SilaAiLogContext, allowedObjects As HashSet(Of String))
-        Dim objects As List(Of String) = SilaSqlPipeline.ExtractSqlObjects(sql)
+        Dim objects As List(Of String) = VelratoSqlPipeline.ExtractSqlObjects(sql)
         If allowedObjects Is Nothing Then
             allowedObjects = SilaSchemaCatalog.GetAllowedObjects()
         End If
@@ -225,7 +225,7 @@ Public NotInheritable Class SilaSqlValidator
         )
 
         For Each match As Match In matches
-            Dim objectName As String = SilaSqlPipeline.NormalizeSqlObjectName(match.Groups(1).Value)
+            Dim objectName As String = VelratoSqlPipeline.NormalizeSqlObjectName(match.Groups(1).Value)
             If objectName <> "" Then result.Add(objectName)
         Next
 

@@ -8,13 +8,13 @@ Public NotInheritable Class SilaStoreDesktop
     ''' </summary>
     Private Shared ReadOnly codeNames As New Dictionary(Of String, String)() From {{"account", "حساب عميل"}, {"group", "مجموعة عملاء"}, {"pending", "بانتظار المعالجة"}, {"processing", "تم الاستلام"}, {"pending_review", "تحت المراجعة"}, {"imported", "مبدئية"}, {"approved", "تم الاعتماد"}, {"confirmed", "مؤكد"}, {"delivered", "تم التسليم"}, {"cancelled", "ملغى"}, {"failed", "متعثر"}, {"paused", "متوقف"}}
     Public Shared Function Repository() As VelratoStoreRepository
-        SilaStoreAvailability.RequireAvailable()
+        VelratoStoreAvailability.RequireAvailable()
         ' The connection string and user number are captured once here. The check below compares
         ' them on each call, so a repository outlives neither a company switch nor a user switch.
         ' It throws instead of running against the other company or user.
-        Dim company = TelvaBexModule.OBJ.SQLconn.ConnectionString, user = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim company = TelvaBexModule.OBJ.SQLconn.ConnectionString, user = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         Return New VelratoStoreRepository(company, user, Sub()
-                                                          If user <> SilaWorkspaceAuthorizationService.CurrentUserNumber() OrElse company <> TelvaBexModule.OBJ.SQLconn.ConnectionString Then Throw New InvalidOperationException("تغيرت الشركة أو المستخدم؛ أعد فتح الشاشة")
+                                                          If user <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() OrElse company <> TelvaBexModule.OBJ.SQLconn.ConnectionString Then Throw New InvalidOperationException("تغيرت الشركة أو المستخدم؛ أعد فتح الشاشة")
                                                       End Sub)
     End Function
     Public Shared Sub TryAction(ByVal action As Action)

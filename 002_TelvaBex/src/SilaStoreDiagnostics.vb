@@ -72,7 +72,7 @@ Public NotInheritable Class SilaStoreDiagnostics
             ' informational only.
             If Not v2 Then
                 Add(list, "الجهاز", "خدمات سيلا", "info",
-                    If(isMain, "هذا هو الجهاز الرئيسي. " & SilaStoreWorker.LastState,
+                    If(isMain, "هذا هو الجهاز الرئيسي. " & VelratoStoreWorker.LastState,
                        "الطلبات والإشعارات تعمل من الجهاز الرئيسي فقط."), "")
             ElseIf age >= 0 AndAlso age < 90 Then
                 Add(list, "الجهاز", "خدمات سيلا", "ok",
@@ -86,7 +86,7 @@ Public NotInheritable Class SilaStoreDiagnostics
                 ' A missing cycle is only a warning on the main machine, which is expected to run
                 ' the worker itself.
                 Add(list, "الجهاز", "خدمات سيلا", If(isMain, "warn", "error"),
-                    If(isMain, "لم تُسجَّل أي دورة بعد. " & SilaStoreWorker.LastState,
+                    If(isMain, "لم تُسجَّل أي دورة بعد. " & VelratoStoreWorker.LastState,
                        "لم يعمل عامل الربط بعد على أي جهاز."),
                     "شغّل سيلا على الجهاز الرئيسي (Is Main Server في شاشة الاتصال بقاعدة البيانات).")
             End If
@@ -151,7 +151,7 @@ Public NotInheritable Class SilaStoreDiagnostics
                 Else
                     ' Only InvalidOperationException is turned into a shown message. Any other
                     ' exception escapes Collect.
-                    SilaStoreProtocol.Endpoint(uri, VelratoStoreRepository.AllowLocalHttp(row))
+                    VelratoStoreProtocol.Endpoint(uri, VelratoStoreRepository.AllowLocalHttp(row))
                 End If
             Catch ex As InvalidOperationException
                 signKey = ex.Message

@@ -22,7 +22,7 @@ Partial Public Class SilaStoreItemControl
 
     Public Sub New(ByVal repository As VelratoStoreRepository)
         Me.New()
-        SilaStoreAvailability.RequireAvailable()
+        VelratoStoreAvailability.RequireAvailable()
         repo = repository
         AddHandler imagesButton.Click, AddressOf OnImagesClick
         AddHandler refreshButton.Click, AddressOf OnRefreshClick

@@ -23,7 +23,7 @@ Public NotInheritable Class SilaStoreOrderNotifications
 
     ''' <summary>Must run where outcome, calendar fan-out and configuration disable commit together.</summary>
     Public Shared Function Sync(connectionString As String, Optional auditUser As Long = 0) As Integer
-        If Not SilaStoreAvailability.IsAvailable Then Return 0
+        If Not VelratoStoreAvailability.IsAvailable Then Return 0
         Using con As New SqlClient.SqlConnection(connectionString)
             con.Open()
             If Not SchemaReady(con) Then Return 0
@@ -85,8 +85,8 @@ Public NotInheritable Class SilaStoreOrderNotifications
     ''' </summary>
     Public Shared Function CanReceive(connectionString As String, actor As Long) As Boolean
         Try
-            If actor < 0 OrElse Not SilaPrivateFeatures.IsEligible() OrElse
-               Not SilaStoreAvailability.IsAvailable OrElse
+            If actor < 0 OrElse Not VelratoPrivateFeatures.IsEligible() OrElse
+               Not VelratoStoreAvailability.IsAvailable OrElse
                Not SilaPermissionEvaluator.CanExecuteLegacyField("ChStoreOrders", False) Then Return False
             Using con As New SqlClient.SqlConnection(connectionString)
                 con.Open()
@@ -108,8 +108,8 @@ Public NotInheritable Class SilaStoreOrderNotifications
                                           id As Long, actor As Long) As DataRow
         ' Non-positive ids and negative actors are rejected before the database is touched.
         If id <= 0 OrElse actor < 0 OrElse
-           Not SilaPrivateFeatures.IsEligible() OrElse
-           Not SilaStoreAvailability.IsAvailable OrElse
+           Not VelratoPrivateFeatures.IsEligible() OrElse
+           Not VelratoStoreAvailability.IsAvailable OrElse
            Not SilaPermissionEvaluator.CanExecuteLegacyField("ChStoreOrders", False) OrElse
            Not SchemaReady(con, tx) Then Return Nothing
 
@@ -138,7 +138,7 @@ Public NotInheritable Class SilaStoreOrderNotifications
         If displayed Is Nothing OrElse displayed.SourceKind <> ReminderKind OrElse displayed.ActionType <> ReminderAction Then _
             Return False
         Dim connectionString = OBJ.SQLconn.ConnectionString
-        Dim actor = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim actor = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         Dim item = SilaReminderService.ReadPersonalItem(connectionString, displayed.ReminderID)
         ' The stored reminder must still match what was displayed; one that changed since it was
         ' shown is not opened.
@@ -165,7 +165,7 @@ Public NotInheritable Class SilaStoreOrderNotifications
             Sub()
                 If generation <> VelratoSessionContext.Current.CacheKey OrElse
                    connectionString <> OBJ.SQLconn.ConnectionString OrElse
-                   actor <> SilaWorkspaceAuthorizationService.CurrentUserNumber() OrElse
+                   actor <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() OrElse
                    Not SilaStoreOrderNotifications.CanReceive(connectionString, actor) Then
                     Throw New UnauthorizedAccessException("تغيرت صلاحية متابعة طلبات المتجر؛ أعد فتح الشاشة.")
                 End If

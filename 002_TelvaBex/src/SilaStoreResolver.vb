@@ -123,17 +123,17 @@ ORDER BY StoreName",
 
         ' An empty normalized term returns the empty three-column table, so the caller adds no
         ' suggestions.
-        Dim normalizedTerm As String = SilaCanonicalTerms.NormalizeArabic(If(term, "")).ToLowerInvariant()
+        Dim normalizedTerm As String = VelratoCanonicalTerms.NormalizeArabic(If(term, "")).ToLowerInvariant()
         If normalizedTerm = "" Then
             Return result
         End If
 
         For Each row As DataRow In dt.Rows
             Dim storeName As String = Convert.ToString(row("StoreName")).Trim()
-            Dim normalizedStoreName As String = SilaCanonicalTerms.NormalizeArabic(storeName).ToLowerInvariant()
+            Dim normalizedStoreName As String = VelratoCanonicalTerms.NormalizeArabic(storeName).ToLowerInvariant()
             ' The best of three measures wins. For example, "main store" against "store north"
             ' scores low as whole strings, but the token pair "store"/"store" gives 1.0.
-            Dim score As Decimal = Math.Max(SilaCanonicalTerms.SimilarityScore(normalizedTerm, normalizedStoreName), CharacterSimilarity(normalizedTerm, normalizedStoreName))
+            Dim score As Decimal = Math.Max(VelratoCanonicalTerms.SimilarityScore(normalizedTerm, normalizedStoreName), CharacterSimilarity(normalizedTerm, normalizedStoreName))
             score = Math.Max(score, BestTokenSimilarity(normalizedTerm, normalizedStoreName))
 
             ' For a 10-character name this allows two edits (1 - 2/10 = 0.8) but not three (0.7).

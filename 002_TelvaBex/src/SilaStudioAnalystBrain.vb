@@ -7,7 +7,7 @@ Friend NotInheritable Class SilaStudioAnalystBrain
         ' Task.Run keeps the analyst off the calling thread. ConfigureAwait(True) resumes on the
         ' captured context. A token cancelled before the start cancels the task, and Await then
         ' throws.
-        Dim analyst = Threading.Tasks.Task.Run(Function() SilaReportStudioAnalyst.AskAsync(context, prompt, current, history, progress, token), token).ConfigureAwait(True)
+        Dim analyst = Threading.Tasks.Task.Run(Function() VelratoReportStudioAnalyst.AskAsync(context, prompt, current, history, progress, token), token).ConfigureAwait(True)
         Dim outcome = Await analyst
         If outcome Is Nothing Then
             Return SilaStudioOutcome.Note("لم أصل إلى نتيجة لهذا الطلب. اكتبه بصيغة أبسط، أو اختر تقريرًا من «تقارير جاهزة».")

@@ -226,7 +226,7 @@ Public NotInheritable Class SilaSubLedgerControlService
                         code,
                         caption,
                         Convert.ToInt32(reader("IsDebit"), CultureInfo.InvariantCulture) <> 0,
-                        SilaAccountClassifier.Normalize(Convert.ToString(reader("ClassCode"), CultureInfo.InvariantCulture)),
+                        VelratoAccountClassifier.Normalize(Convert.ToString(reader("ClassCode"), CultureInfo.InvariantCulture)),
                         "BarTree",
                         True))
                 End While
@@ -330,7 +330,7 @@ Public NotInheritable Class SilaSubLedgerControlService
 
         Dim cleanClass = ""
         If Not String.IsNullOrWhiteSpace(classCode) Then
-            cleanClass = SilaAccountClassifier.Normalize(classCode)
+            cleanClass = VelratoAccountClassifier.Normalize(classCode)
             If cleanClass = "" Then Throw New InvalidOperationException("تصنيف الحساب غير معروف.")
         End If
 
@@ -530,7 +530,7 @@ Public NotInheritable Class SilaSubLedgerControlService
     Public Shared Function HospitalTypesVisible() As Boolean
         Try
             ' Any error from the module check hides the hospital types.
-            Return SilaModuleAccessService.ScopeAvailable("Hospital")
+            Return VelratoModuleAccessService.ScopeAvailable("Hospital")
         Catch
             Return False
         End Try

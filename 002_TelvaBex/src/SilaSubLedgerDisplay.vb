@@ -52,7 +52,7 @@ Public NotInheritable Class SilaSubLedgerDisplay
             ' Only the expiry is cleared, so the next call reloads even for the same key.
             _cacheUntil = DateTime.MinValue
         End SyncLock
-        SilaSubLedgerPickPolicy.ForgetResolved()
+        VelratoSubLedgerPickPolicy.ForgetResolved()
     End Sub
 
 #End Region

@@ -335,7 +335,7 @@ Public NotInheritable Class SilaSubLedgerReportService
                 If Not ownerByTree.ContainsKey(treeId) Then ownerByTree(treeId) = c
             Next
         Next
-        Return CollapsePartyRows(rows, ownerByTree, SilaPartyLinkService.LeafOwnerMap(connectionString))
+        Return CollapsePartyRows(rows, ownerByTree, VelratoPartyLinkService.LeafOwnerMap(connectionString))
     End Function
 
     ' تجميع الصفوف بمفتاح (رقم الحساب الإجمالي، رقم البطاقة PartyID). البطاقة

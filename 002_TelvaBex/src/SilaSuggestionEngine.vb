@@ -48,7 +48,7 @@ Public NotInheritable Class SilaSuggestionEngine
 
             builtResult.PendingSession = session
             ' Buttons carry the session id and entity type, which ties each pick to this session.
-            builtResult.ReplyMarkup = SilaTelegramInlinePicker.BuildPicker(session.SessionId, session.PendingEntityType, rankedOptions, logContext)
+            builtResult.ReplyMarkup = VelratoTelegramInlinePicker.BuildPicker(session.SessionId, session.PendingEntityType, rankedOptions, logContext)
             builtResult.MessageText = BuildMessageText(plan, ambiguity, rankedOptions.Count, limitApplied)
             Return builtResult
         Catch ex As Exception
@@ -68,7 +68,7 @@ Public NotInheritable Class SilaSuggestionEngine
         For Each optionItem In ambiguity.Options
             ' Null options are skipped but still count toward sourceOptionCount.
             If optionItem Is Nothing Then Continue For
-            Dim similarityScore As Decimal = SilaCanonicalTerms.SimilarityScore(ambiguity.SourceText, optionItem.Label)
+            Dim similarityScore As Decimal = VelratoCanonicalTerms.SimilarityScore(ambiguity.SourceText, optionItem.Label)
 
             Dim candidate As New VelratoSuggestionOption() With {
                 .EntityType = optionItem.EntityType,

@@ -41,19 +41,19 @@ Public NotInheritable Class SilaSupplierPerformanceService
                                 connectionString As String,
                                 filter As SilaSupplierPerformanceFilter) As DataTable
         SilaOrderWorkflowSql.RequireOpen(connection, Nothing)
-        Dim schema = SilaPurchaseAnalysisService.Schema(connection, connectionString)
+        Dim schema = VelratoPurchaseAnalysisService.Schema(connection, connectionString)
         ' Without the needed schema an empty table with the full column set is returned, so
         ' callers can bind it unchanged.
         If Not (schema.Ready AndAlso schema.OrderState AndAlso schema.LineExpected) Then Return EmptyResult()
 
-        Dim booksUser As String = SilaPurchaseAnalysisService.UserBooksSql(filter.UserNo)
-        Dim sheetSql As String = SilaPurchaseAnalysisService.SheetConditionSql(filter.SheetCondition)
+        Dim booksUser As String = VelratoPurchaseAnalysisService.UserBooksSql(filter.UserNo)
+        Dim sheetSql As String = VelratoPurchaseAnalysisService.SheetConditionSql(filter.SheetCondition)
         Dim headerSql As String = If(filter.FromDate.HasValue, " AND f.DocumentDate>=@from", "") &
                                    If(filter.ToDate.HasValue, " AND f.DocumentDate<@to", "")
         Dim extraSql As String = If(filter.SupplierTreeID > 0, " AND f.TreeID=@supplier", "") &
                                  If(filter.BranchID > 0 AndAlso schema.HeaderBranch, " AND ISNULL(f.BranchID,0)=@branch", "")
         Dim receiptsTracked As Boolean = SilaDocumentLinkService.SchemaReady(connection, Nothing)
-        Dim priceSql As String = SilaPurchaseAnalysisService.PriceSql("h")
+        Dim priceSql As String = VelratoPurchaseAnalysisService.PriceSql("h")
 
         Dim sql As New StringBuilder()
         sql.Append("WITH obooks AS (SELECT SheetID FROM dbo.TblSheet WHERE ISNULL(Del,0)<>1 AND DocumentType=18").Append(booksUser).Append(sheetSql).Append("), ")

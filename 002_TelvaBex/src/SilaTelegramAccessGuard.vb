@@ -109,7 +109,7 @@ Public NotInheritable Class SilaTelegramAccessGuard
     ''' يتحقق أن مجموعة مستخدم سيلا ما تزال تملك صلاحية بوت التلجرام.
     ''' </summary>
     Public Shared Function HasBotPermission(userRow As DataRow, userNo As Integer) As Boolean
-        If Not SilaAiProviderSettings.EnforceBotPermission Then Return True
+        If Not VelratoAiProviderSettings.EnforceBotPermission Then Return True
         If userRow Is Nothing OrElse userRow.Table Is Nothing Then Return False
         ' When the group table has no such column, the check passes.
         If Not userRow.Table.Columns.Contains("BarSilaTelegramBot") Then Return True
@@ -160,7 +160,7 @@ Public NotInheritable Class SilaTelegramAccessGuard
     Public Shared Function StillAllowed(userNo As Integer, telegramUserId As Long) As Boolean
         If userNo <= 0 Then Return False
         Try
-            If SilaAiProviderSettings.EnforceBotPermission Then
+            If VelratoAiProviderSettings.EnforceBotPermission Then
                 ' The LEFT JOIN keeps a row when the group has no security record. Its columns are
                 ' then null, which ToInt reads as 0, so permission is denied.
                 Dim t As DataTable = SilaSqlExecutor.ExecuteLookup(
@@ -262,7 +262,7 @@ Public NotInheritable Class SilaTelegramAccessGuard
 
         Try
             Dim status As String = ReadBindingStatus(telegramUserId, userNo)
-            Dim requireApproval As Boolean = (SilaAiProviderSettings.TelegramBindingMode = 1)
+            Dim requireApproval As Boolean = (VelratoAiProviderSettings.TelegramBindingMode = 1)
 
             ' A blocked status wins in every mode and is checked before anything else.
             If String.Equals(status, "blocked", StringComparison.OrdinalIgnoreCase) Then
@@ -299,7 +299,7 @@ Public NotInheritable Class SilaTelegramAccessGuard
             })
             ' A read or write failure blocks access only when approval is required; otherwise the
             ' user continues.
-            If SilaAiProviderSettings.TelegramBindingMode = 1 Then
+            If VelratoAiProviderSettings.TelegramBindingMode = 1 Then
                 decision.Allowed = False
                 decision.MessageText = "تعذر التحقق من ربط حسابك في Telegram. حاول لاحقًا أو راجع مدير النظام."
             End If
@@ -376,7 +376,7 @@ Public NotInheritable Class SilaTelegramAccessGuard
         Dim status As String = ReadBindingStatus(telegramUserId, userNo)
         If String.Equals(status, "blocked", StringComparison.OrdinalIgnoreCase) Then Return True
         ' In approval mode, a link that is missing or still pending also counts as blocked.
-        If SilaAiProviderSettings.TelegramBindingMode = 1 Then
+        If VelratoAiProviderSettings.TelegramBindingMode = 1 Then
             If status = "" OrElse String.Equals(status, "pending", StringComparison.OrdinalIgnoreCase) Then Return True
         End If
         Return False

@@ -89,7 +89,7 @@ Public NotInheritable Class SilaTelegramAuthService
         ' withdrawn, the persisted session must stop being usable immediately.
         If SilaTelegramAccessGuard.NeedsRevalidation(chatId) Then
             Dim stillAllowed As Boolean = If(
-                SilaAiChannelPolicy.IsWebChat(chatId),
+                VelratoAiChannelPolicy.IsWebChat(chatId),
                 SilaTelegramAccessGuard.StillAllowedForWeb(session.UserNo),
                 SilaTelegramAccessGuard.StillAllowed(session.UserNo, session.TelegramUserId))
             If Not stillAllowed Then
@@ -162,7 +162,7 @@ Public NotInheritable Class SilaTelegramAuthService
             If groupName <> "" Then buttonText &= " - " & groupName
 
             Dim callbackData As String = "auth_user|" & userNo.ToString(CultureInfo.InvariantCulture)
-            rows.Add({SilaTelegramInlinePicker.BuildCallbackButton(buttonText, callbackData, logContext)})
+            rows.Add({VelratoTelegramInlinePicker.BuildCallbackButton(buttonText, callbackData, logContext)})
             count += 1
         Next
 
@@ -377,8 +377,8 @@ Public NotInheritable Class SilaTelegramAuthService
     ''' given user, built from the user's permission row in the database.
     ''' </summary>
     Friend Shared Function OpenTrustedWebSession(chatId As Long, userNo As Integer, licenseWork As SilaLicenseWork, Optional logContext As SilaAiLogContext = Nothing) As SilaTelegramAuthSession
-        If userNo <= 0 OrElse Not SilaAiChannelPolicy.IsWebChat(chatId) OrElse
-           SilaAiChannelPolicy.WebUserNo(chatId) <> userNo Then
+        If userNo <= 0 OrElse Not VelratoAiChannelPolicy.IsWebChat(chatId) OrElse
+           VelratoAiChannelPolicy.WebUserNo(chatId) <> userNo Then
             Return Nothing
         End If
         Dim userRow As DataRow = LoadUserRow(userNo, logContext)

@@ -491,7 +491,7 @@ Friend NotInheritable Class SilaTreeRenumberService
         Dim alwaysParty = New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From
                           {"TreeID_Customer", "TreeID_Supplier", "TreeID_FatoraTree", "TreeID_FatoraTree2",
                            "EsalTreeID_ma", "EsalTreeID_ma2", "EsalTreeID_da", "EsalTreeID_da2"}
-        Dim candidates = alwaysParty.Union(SilaAccountClassifier.SheetRootCodes.Keys,
+        Dim candidates = alwaysParty.Union(VelratoAccountClassifier.SheetRootCodes.Keys,
                                            StringComparer.OrdinalIgnoreCase)
         Dim columns = New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         Using command As New SqlClient.SqlCommand(

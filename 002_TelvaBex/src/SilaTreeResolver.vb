@@ -252,7 +252,7 @@ Public NotInheritable Class SilaTreeResolver
         Return SilaSqlExecutor.ExecuteLookup(sql,
             New SqlParameter() {
                 New SqlParameter("@term", SqlDbType.NVarChar, 300) With {
-                    .Value = SilaCanonicalTerms.NormalizeDigitsToWestern(term)
+                    .Value = VelratoCanonicalTerms.NormalizeDigitsToWestern(term)
                 }
             }, logContext)
     End Function
@@ -293,7 +293,7 @@ Public NotInheritable Class SilaTreeResolver
             Dim normalizedCode As String = NormalizeTreeSearchText(code)
 
             Dim score As Decimal = Math.Max(
-                SilaCanonicalTerms.SimilarityScore(normalizedTerm, normalizedName),
+                VelratoCanonicalTerms.SimilarityScore(normalizedTerm, normalizedName),
                 CharacterSimilarity(normalizedTerm, normalizedName))
 
             ' Any shared word scores 1 here. For example, "petty cash" against "cash box" matches
@@ -302,7 +302,7 @@ Public NotInheritable Class SilaTreeResolver
             score = Math.Max(score, BestTokenSimilarity(normalizedTerm, normalizedName))
 
             If normalizedCode <> "" Then
-                score = Math.Max(score, SilaCanonicalTerms.SimilarityScore(normalizedTerm, normalizedCode))
+                score = Math.Max(score, VelratoCanonicalTerms.SimilarityScore(normalizedTerm, normalizedCode))
                 ' An exact code match forces the score to 1.
                 If normalizedCode = normalizedTerm Then
                     score = Math.Max(score, 1D)
@@ -355,7 +355,7 @@ Public NotInheritable Class SilaTreeResolver
     Public Shared Function SqlNameExpr(expression As String) As String
         ' CR, LF, tab and non-breaking space become spaces before trimming, matching what OneLine
         ' does to the typed term.
-        Dim compactExpression As String = SilaCanonicalTerms.SqlNormExpr("LTRIM(RTRIM(REPLACE(REPLACE(REPLACE(REPLACE(ISNULL(" & expression & ",N'') COLLATE Latin1_General_BIN2,NCHAR(13),N' '),NCHAR(10),N' '),NCHAR(9),N' '),NCHAR(160),N' ')))")
+        Dim compactExpression As String = VelratoCanonicalTerms.SqlNormExpr("LTRIM(RTRIM(REPLACE(REPLACE(REPLACE(REPLACE(ISNULL(" & expression & ",N'') COLLATE Latin1_General_BIN2,NCHAR(13),N' '),NCHAR(10),N' '),NCHAR(9),N' '),NCHAR(160),N' ')))")
         ' Each REPLACE pass turns a run of n spaces into ceil(n/2) spaces. Three passes bring runs
         ' of up to 8 spaces down to one; a run of 9 ends as 2.
         Return "REPLACE(REPLACE(REPLACE(" & compactExpression & ",N'  ',N' '),N'  ',N' '),N'  ',N' ')"
@@ -464,8 +464,8 @@ Public NotInheritable Class SilaTreeResolver
     Private Shared Function NormalizeTreeSearchText(value As String) As String
         ' The same steps (Arabic normalization, digit conversion, trim, invariant lowercase) are
         ' applied to the term, name and code so they compare alike.
-        Return SilaCanonicalTerms.NormalizeDigitsToWestern(
-            SilaCanonicalTerms.NormalizeArabic(If(value, "")
+        Return VelratoCanonicalTerms.NormalizeDigitsToWestern(
+            VelratoCanonicalTerms.NormalizeArabic(If(value, "")
                 )).Trim().ToLowerInvariant()
     End Function
 

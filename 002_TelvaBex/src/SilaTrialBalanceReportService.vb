@@ -39,7 +39,7 @@ Public NotInheritable Class SilaTrialBalanceReportService
         ' Resolution runs only for typed cost center text without an id. When no text was typed,
         ' BuildDraft may already have set the user's default id, which skips this block.
         If draft.CostCenterText <> "" AndAlso draft.CostCenterId <= 0 Then
-            Dim resolved As SilaEntityResolutionResult = SilaCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {
+            Dim resolved As SilaEntityResolutionResult = VelratoCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {
                                                                                         .Text = draft.CostCenterText
                                                                                     }, logContext)
 
@@ -61,7 +61,7 @@ Public NotInheritable Class SilaTrialBalanceReportService
     End Function
 
     Public Shared Function LooksLikeTrialBalanceRequest(text As String) As Boolean
-        Dim normalized As String = SilaCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
+        Dim normalized As String = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
         If normalized = "" Then Return False
         If normalized.Contains("trial balance") Then Return True
         Return ContainsAny(normalized, New String() {
@@ -106,7 +106,7 @@ Public NotInheritable Class SilaTrialBalanceReportService
 
         ' The picked id is looked up again because the cost center may have changed since the
         ' picker was shown.
-        Dim costCenter As VelratoEntityRef = SilaCostCenterResolver.LookupById(entityId, logContext)
+        Dim costCenter As VelratoEntityRef = VelratoCostCenterResolver.LookupById(entityId, logContext)
         If costCenter Is Nothing OrElse Not costCenter.Id.HasValue Then
             Return SilaProcessResult.CreateFailure("مركز التكلفة المحدد لم يعد صالحاً.", "")
         End If
@@ -157,7 +157,7 @@ Public NotInheritable Class SilaTrialBalanceReportService
     Private Shared Function DetectReportType(text As String,
                                              logContext As SilaAiLogContext) As String
 
-        Dim normalized As String = SilaCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
+        Dim normalized As String = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
 
         ' The combined phrases are tested first because they contain the single words below and
         ' would otherwise be read as detail only. Text with no matching phrase gets both views.
@@ -222,7 +222,7 @@ Public NotInheritable Class SilaTrialBalanceReportService
             .Options = options
         }
         SilaAiSessionStore.SavePendingPlan(pending)
-        Dim picker As InlineKeyboardMarkup = SilaTelegramInlinePicker.BuildPicker(pending.SessionId, EntityCostCenter, options, logContext)
+        Dim picker As InlineKeyboardMarkup = VelratoTelegramInlinePicker.BuildPicker(pending.SessionId, EntityCostCenter, options, logContext)
         Return SilaProcessResult.CreateNeedUserPick("اختر مركز تكلفة ميزان المراجعة:", picker, pending)
     End Function
 
@@ -726,7 +726,7 @@ Public NotInheritable Class SilaTrialBalanceReportService
 
             draft.CostCenterId = session.TreeCostID
 
-            Dim costCenter As VelratoEntityRef = SilaCostCenterResolver.LookupById(session.TreeCostID, logContext)
+            Dim costCenter As VelratoEntityRef = VelratoCostCenterResolver.LookupById(session.TreeCostID, logContext)
             If costCenter IsNot Nothing Then
                 draft.CostCenterName = If(costCenter.Name, "")
             End If
@@ -818,10 +818,10 @@ Public NotInheritable Class SilaTrialBalanceReportService
     End Function
 
     Private Shared Function ContainsAny(text As String, tokens As IEnumerable(Of String)) As Boolean
-        Dim source As String = SilaCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
+        Dim source As String = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
         If tokens Is Nothing Then Return False
         For Each tokenItem As String In tokens
-            Dim token As String = SilaCanonicalTerms.NormalizeArabic(If(tokenItem, "")).ToLowerInvariant()
+            Dim token As String = VelratoCanonicalTerms.NormalizeArabic(If(tokenItem, "")).ToLowerInvariant()
             ' Empty tokens are skipped because an empty string is contained in every text.
             If token <> "" AndAlso source.Contains(token) Then Return True
         Next

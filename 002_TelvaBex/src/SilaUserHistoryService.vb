@@ -189,8 +189,8 @@ Public NotInheritable Class SilaUserHistoryService
             TelvaBexModule.UserCaption = session.UserName
             ' The limits of 120 and 900 characters apply after the channel-specific text
             ' conversion.
-            Dim cleanHarakaType As String = CleanHistoryText(SilaAiChannelText.ForChannel(session.ChatId, harakaType), 120)
-            Dim cleanHarakaWasf As String = CleanHistoryText(SilaAiChannelText.ForChannel(session.ChatId, harakaWasf), 900)
+            Dim cleanHarakaType As String = CleanHistoryText(VelratoAiChannelText.ForChannel(session.ChatId, harakaType), 120)
+            Dim cleanHarakaWasf As String = CleanHistoryText(VelratoAiChannelText.ForChannel(session.ChatId, harakaWasf), 900)
             TelvaBexModule.SetUserHistory(documentType, documentId, cleanHarakaType, cleanHarakaWasf)
         Catch ex As Exception
         Finally
@@ -247,7 +247,7 @@ Public NotInheritable Class SilaUserHistoryService
     Private Shared Function LooksLikePermissionDenied(messageText As String, errorMessage As String) As Boolean
         Dim text As String = (If(messageText, "") & " " & If(errorMessage, "")).Trim()
         If text = "" Then Return False
-        Dim normalized As String = SilaCanonicalTerms.NormalizeArabic(text)
+        Dim normalized As String = VelratoCanonicalTerms.NormalizeArabic(text)
         Return normalized.Contains("صلاحية") OrElse
                normalized.Contains("لا تملك")
     End Function

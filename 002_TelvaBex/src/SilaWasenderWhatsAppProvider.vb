@@ -191,7 +191,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
         RejectBlankOptional(request.PhoneNumber, NameOf(request.PhoneNumber))
         RejectBlankOptional(request.ProxyUrl, NameOf(request.ProxyUrl))
         If Not String.IsNullOrWhiteSpace(request.Name) Then payload.Add("name", request.Name.Trim())
-        If Not String.IsNullOrWhiteSpace(request.PhoneNumber) Then payload.Add("phone_number", SilaWhatsAppE164.Normalize(request.PhoneNumber))
+        If Not String.IsNullOrWhiteSpace(request.PhoneNumber) Then payload.Add("phone_number", VelratoWhatsAppE164.Normalize(request.PhoneNumber))
         If request.AccountProtection.HasValue Then payload.Add("account_protection", request.AccountProtection.Value)
         If request.LogMessages.HasValue Then payload.Add("log_messages", request.LogMessages.Value)
         If request.ReadIncomingMessages.HasValue Then payload.Add("read_incoming_messages", request.ReadIncomingMessages.Value)
@@ -340,7 +340,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
             summaries.Add(New VelratoWhatsAppRemoteSessionSummary() With {
                 .SessionId = GetRequiredIdentifier(sessionItem, "id"),
                 .Name = GetRequiredString(sessionItem, "name").Trim(),
-                .PhoneNumber = SilaWhatsAppE164.Normalize(GetRequiredString(sessionItem, "phone_number")),
+                .PhoneNumber = VelratoWhatsAppE164.Normalize(GetRequiredString(sessionItem, "phone_number")),
                 .Status = NormalizeStatus(GetRequiredString(sessionItem, "status"))
             })
         Next
@@ -830,7 +830,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
 
     Public Async Function IsOnWhatsAppAsync(sessionApiKey As String, recipientE164 As String, cancellationToken As CancellationToken) As Task(Of SilaWhatsAppPhoneVerificationResult) Implements ISilaWhatsAppPhoneVerificationProvider.IsOnWhatsAppAsync
         Dim key = RequireSessionKey(sessionApiKey)
-        Dim recipient = SilaWhatsAppE164.Normalize(recipientE164)
+        Dim recipient = VelratoWhatsAppE164.Normalize(recipientE164)
         Try
             Using response = Await SendAsync(HttpMethod.Get, "api/on-whatsapp/" & Uri.EscapeDataString(recipient), Nothing, key, cancellationToken).ConfigureAwait(False)
                 Dim body = Await ReadResponseBodyAsync(response).ConfigureAwait(False)
@@ -961,7 +961,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
                                          cancellationToken As CancellationToken) As Task(Of SilaWhatsAppSendResult)
         If request Is Nothing Then Throw New ArgumentNullException(NameOf(request))
         Dim key = RequireSessionKey(sessionApiKey)
-        Dim payload = New JObject() From {{"to", SilaWhatsAppE164.Normalize(request.Recipient)}}
+        Dim payload = New JObject() From {{"to", VelratoWhatsAppE164.Normalize(request.Recipient)}}
         ' Plain text sends always carry "text", as an empty string when it is null. Media sends
         ' add it only when it is non-blank.
         If String.IsNullOrWhiteSpace(mediaKind) OrElse Not String.IsNullOrWhiteSpace(request.Text) Then payload.Add("text", If(request.Text, String.Empty))
@@ -1081,7 +1081,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
         ' account_protection is always sent as true on creation.
         Dim payload = New JObject() From {
             {"name", request.Name.Trim()},
-            {"phone_number", SilaWhatsAppE164.Normalize(request.PhoneNumber)},
+            {"phone_number", VelratoWhatsAppE164.Normalize(request.PhoneNumber)},
             {"account_protection", True}
         }
         Dim accountToken = GetAccountToken()

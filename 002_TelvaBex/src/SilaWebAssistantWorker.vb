@@ -122,7 +122,7 @@ Public NotInheritable Class SilaWebAssistantWorker
     Friend Shared Function ComputeState() As String
         Try
             ' Any failure in the route or licence check counts as unlicensed.
-            If Not SilaWebSeats.RouteAllowsWeb() OrElse Not SilaModuleAccessService.HasSilaAiLicence() Then Return "unlicensed"
+            If Not VelratoWebSeats.RouteAllowsWeb() OrElse Not VelratoModuleAccessService.HasSilaAiLicence() Then Return "unlicensed"
         Catch
             Return "unlicensed"
         End Try
@@ -311,7 +311,7 @@ Public NotInheritable Class SilaWebAssistantWorker
             result = New SilaAssistantGateway.TurnResult() With {.ErrorCode = "WEB_ASSISTANT_UNLICENSED"}
         ElseIf state = "no_key" OrElse state = "quota" Then
             result = New SilaAssistantGateway.TurnResult() With {.ErrorCode = If(state = "quota", QuotaErrorCode(), "WEB_ASSISTANT_FAILED")}
-        ElseIf Not SilaWebSeats.UserHoldsAi(connection, Convert.ToInt64(row("UserNo"))) Then
+        ElseIf Not VelratoWebSeats.UserHoldsAi(connection, Convert.ToInt64(row("UserNo"))) Then
             result = New SilaAssistantGateway.TurnResult() With {.ErrorCode = "WEB_ASSISTANT_NO_SEAT"}
         ElseIf kind = "action" AndAlso Not ConsumeSource(connection, row("SourceTurnID")) Then
             result = New SilaAssistantGateway.TurnResult() With {.ErrorCode = "WEB_ASSISTANT_REPLAY"}

@@ -77,7 +77,7 @@ Public NotInheritable Class SilaWebAutoRepair
                 Return EnsureDatabaseAccess(connection)
             End Using
         Catch ex As Exception When TypeOf ex Is SqlException OrElse TypeOf ex Is InvalidOperationException OrElse TypeOf ex Is ArgumentException
-            Return SilaSqlDiagnostics.Describe(ex)
+            Return VelratoSqlDiagnostics.Describe(ex)
         End Try
     End Function
 
@@ -98,9 +98,9 @@ Public NotInheritable Class SilaWebAutoRepair
             ' LOGIN. Those get the advice to open as a database administrator; anything else
             ' gets the generic description.
             If ex.Class >= 14 Then
-                Return "الحساب الحالي لا يملك صلاحية إنشاء الحسابات على الخادم؛ افتح سيلا بحساب مدير قاعدة البيانات (" & SilaSqlDiagnostics.DescribeNumber(ex.Number) & ")"
+                Return "الحساب الحالي لا يملك صلاحية إنشاء الحسابات على الخادم؛ افتح سيلا بحساب مدير قاعدة البيانات (" & VelratoSqlDiagnostics.DescribeNumber(ex.Number) & ")"
             End If
-            Return SilaSqlDiagnostics.Describe(ex)
+            Return VelratoSqlDiagnostics.Describe(ex)
         End Try
     End Function
 
@@ -273,9 +273,9 @@ Public NotInheritable Class SilaWebAutoRepair
             End Using
         Catch ex As SqlException
             ' Any SqlException here, whatever its number, is reported as needing sysadmin.
-            Return "يتطلب التبديل حساب مدير قاعدة بيانات (sysadmin) على الخادم (" & SilaSqlDiagnostics.DescribeNumber(ex.Number) & ")"
+            Return "يتطلب التبديل حساب مدير قاعدة بيانات (sysadmin) على الخادم (" & VelratoSqlDiagnostics.DescribeNumber(ex.Number) & ")"
         Catch ex As Exception When TypeOf ex Is InvalidOperationException OrElse TypeOf ex Is ArgumentException
-            Return SilaSqlDiagnostics.Describe(ex)
+            Return VelratoSqlDiagnostics.Describe(ex)
         End Try
     End Function
 
@@ -502,10 +502,10 @@ Public NotInheritable Class SilaWebAutoRepair
         Catch ex As SilaWebUacDeclinedException
             report.Ok = False
             report.Summary = "لم يُمنح إذن المسؤول لإعادة تشغيل SQL Server؛ ما عداه نُفذ."
-            report.Steps.Add(New SilaWebRepairStep() With {.Caption = "إعادة تشغيل SQL Server", .State = "skipped", .Detail = "رُفض إذن المسؤول."})
+            report.Steps.Add(New VelratoWebRepairStep() With {.Caption = "إعادة تشغيل SQL Server", .State = "skipped", .Detail = "رُفض إذن المسؤول."})
         Catch ex As Exception When TypeOf ex Is SqlException OrElse TypeOf ex Is InvalidOperationException OrElse TypeOf ex Is ArgumentException
             report.Ok = False
-            report.Summary = "توقف الإصلاح: " & SilaSqlDiagnostics.Describe(ex)
+            report.Summary = "توقف الإصلاح: " & VelratoSqlDiagnostics.Describe(ex)
         End Try
         Return report
     End Function
@@ -531,7 +531,7 @@ Public NotInheritable Class SilaWebAutoRepair
         Catch ex As Exception
             ' Unlike the other probes, this catches every exception type, so the first step
             ' always records a result.
-            Return SilaSqlDiagnostics.Describe(ex)
+            Return VelratoSqlDiagnostics.Describe(ex)
         End Try
     End Function
 

@@ -105,7 +105,7 @@ Friend NotInheritable Class SilaWebContractUpkeep
         ' logs again.
         If line <> "" AndAlso Not String.Equals(line, _lastHeadlessContractLine, StringComparison.Ordinal) Then
             _lastHeadlessContractLine = line
-            SilaWebEvents.Add(line)
+            VelratoWebEvents.Add(line)
         End If
         Return outcome
     End Function
@@ -126,13 +126,13 @@ Friend NotInheritable Class SilaWebContractUpkeep
             ' The connection details are captured on the login thread before the background task
             ' starts.
             Dim connectionString = TelvaBexModule.OBJ.SQLconn.ConnectionString
-            Dim actor = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+            Dim actor = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
             Dim isCloud = SilaWebSecureLink.IsCloudCompany()
             ' The task is not awaited. RunOnce catches its own errors and reports through the
             ' event log.
             System.Threading.Tasks.Task.Run(Function() RunOnce(connectionString, actor, isCloud))
         Catch ex As Exception
-            SilaWebEvents.Add("تعذر فحص تحديث سيلا ويب بعد الدخول: " & ex.GetType().Name)
+            VelratoWebEvents.Add("تعذر فحص تحديث سيلا ويب بعد الدخول: " & ex.GetType().Name)
         End Try
     End Sub
 
@@ -164,7 +164,7 @@ Friend NotInheritable Class SilaWebContractUpkeep
     End Function
 
     Private Shared Function Note(line As String) As String
-        SilaWebEvents.Add(line)
+        VelratoWebEvents.Add(line)
         Return line
     End Function
 End Class

@@ -56,7 +56,7 @@ Friend NotInheritable Class SilaWebNativeReadScope
             If rawEpoch Is Nothing OrElse rawEpoch Is DBNull.Value Then Return Nothing
             Return New Capture() With {.UserNo = userNo, .Source = source, .Epoch = CType(rawEpoch, Guid), .Generation = SilaPermissionPriorPolicyStore.CurrentNativeGeneration(source, userNo)}
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "WebNativeReadScope.Capture", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "WebNativeReadScope.Capture", "", Nothing)
             Return Nothing
         End Try
     End Function

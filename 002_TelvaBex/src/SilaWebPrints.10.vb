@@ -176,8 +176,8 @@ Partial Public NotInheritable Class SilaWebPrints
         Using SilaReportStudioService.EnterActor(context)
             ' تُمنح جميع قوائم M5 مورداً واحداً من كتالوج القوائم 1–6؛ لا تظهر صفاً لقائمة ممنوعة بوصفها لغزاً أو عدم توفر بيانات.
             If Not context.ReportAllowed("BarFinancialStatements") OrElse
-                    Not SilaModuleAccessService.ScopeAvailable("FinancialSheets") OrElse
-                    Not SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then Return entries
+                    Not VelratoModuleAccessService.ScopeAvailable("FinancialSheets") OrElse
+                    Not VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then Return entries
             For Each key In NativeStatementTitles.Keys
                 entries.Add(NativeStatementEntry(key))
             Next

@@ -26,8 +26,8 @@ Partial Public NotInheritable Class SilaWebPrints
         Using SilaReportStudioService.EnterActor(context)
             SilaReportStudioService.DemandCurrentAuthority(context)
             If Not context.ReportAllowed("BarFinancialStatements") OrElse
-               Not SilaModuleAccessService.ScopeAvailable("FinancialSheets") OrElse
-               Not SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then
+               Not VelratoModuleAccessService.ScopeAvailable("FinancialSheets") OrElse
+               Not VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then
                 Throw New UnauthorizedAccessException("لا توجد صلاحية أو ترخيص القوائم المالية والمبالغ.")
             End If
             ' Native statements cover the whole company or a branch. Any resolved cost center
@@ -46,7 +46,7 @@ Partial Public NotInheritable Class SilaWebPrints
                 ' With no period given, the first row returned by LoadPeriodsReadOnly is used.
                 ' A company with no periods fails.
                 If periodId = 0 Then
-                    Dim periods = SilaFinancialStatementsSchemaService.LoadPeriodsReadOnly(context.Source)
+                    Dim periods = VelratoFinancialStatementsSchemaService.LoadPeriodsReadOnly(context.Source)
                     If periods.Rows.Count = 0 Then Throw New InvalidOperationException("لم تعرف فترات مالية في هذه الشركة.")
                     periodId = Convert.ToInt64(periods.Rows(0)("PeriodID"), CultureInfo.InvariantCulture)
                 End If

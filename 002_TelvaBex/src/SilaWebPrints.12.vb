@@ -41,7 +41,7 @@ Partial Public NotInheritable Class SilaWebPrints
         Select Case family
             Case "financialtxn"
                 Call DemandPrint(user, "accounting.financialtxn.print")
-                Using report = SilaFinancialVoucherPrintService.LoadAuthorized(cs, sheet, document, True,
+                Using report = VelratoFinancialVoucherPrintService.LoadAuthorized(cs, sheet, document, True,
                     Sub(connection, transaction)
                         ' Compound classification is checked inside the loader's own connection
                         ' and transaction, alongside the data it loads.
@@ -87,7 +87,7 @@ Partial Public NotInheritable Class SilaWebPrints
                 head = heads.Rows(0)
                 ' The same order expression feeds ROW_NUMBER and the final ORDER BY. This keeps
                 ' GridIndex numbering in step with the printed row order.
-                Dim lineOrder As String = SilaDocumentLineOrder.OrderSql(connection, transaction, False, "q")
+                Dim lineOrder As String = VelratoDocumentLineOrder.OrderSql(connection, transaction, False, "q")
                 master = VelratoStoreRepository.Table(connection, transaction,
                                                               "SELECT ROW_NUMBER() OVER(ORDER BY " & lineOrder & ") GridIndex,q.Currma,q.Currda,q.ma,q.da,q.CurrID,q.CurrSarf,q.Note,t.TreeNum+N'-'+t.TreeName TreeName," & mainAccount &
                                                               " TreeParentName,c.CurrName,CONVERT(nvarchar(30),co.TreeCostID)+N'-'+co.TreeCostName TreeCostName,p.ProjectName,CONVERT(nvarchar(30),w.GarmetraAmalID)+N' - '+w.GarmetraAmalName GarmetraAmalName,q.GarmetraAmalHarakaType" &

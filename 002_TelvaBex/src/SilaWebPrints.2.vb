@@ -39,7 +39,7 @@ Partial Public NotInheritable Class SilaWebPrints
         Dim raw As DataTable
         Dim scope As String
         Using SilaReportStudioService.EnterActor(context)
-            If Not SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts() OrElse Not context.ReportAllowed(If(key = "trial_balance", "BarMezanAlmoraja", "BarFixedAssetReports")) Then Throw New UnauthorizedAccessException("لا توجد صلاحية التقرير أو المبالغ.")
+            If Not VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts() OrElse Not context.ReportAllowed(If(key = "trial_balance", "BarMezanAlmoraja", "BarFixedAssetReports")) Then Throw New UnauthorizedAccessException("لا توجد صلاحية التقرير أو المبالغ.")
             Dim branchId = If(key = "trial_balance", NativeReportId(args, "branch_id"), 0L)
             ' A trial balance with no branch chosen is forced to the work branch for users who
             ' cannot see all branches. Zero means all branches only for those who can.
@@ -63,7 +63,7 @@ Partial Public NotInheritable Class SilaWebPrints
             ' Fixed-asset reports cannot be filtered by branch or cost center. They require
             ' company-wide scope and a user who is not locked to a cost center.
             If key <> "trial_balance" AndAlso (Not scopeRecord.AllBranches OrElse SilaReportDimensions.UserLockedToCostCenter()) Then Throw New InvalidOperationException("لا يدعم مصدر الأصول الحالي تقريراً مالياً جزئياً للفروع أو مركز التكلفة؛ يلزم نطاق الشركة الكامل.")
-            If key <> "trial_balance" AndAlso Not SilaModuleAccessService.ScopeAvailable("FixedAssets") Then Throw New UnauthorizedAccessException("وحدة الأصول غير مرخصة.")
+            If key <> "trial_balance" AndAlso Not VelratoModuleAccessService.ScopeAvailable("FixedAssets") Then Throw New UnauthorizedAccessException("وحدة الأصول غير مرخصة.")
             Using connection As New SqlConnection(context.Source)
                 connection.Open()
                 Using snapshot = connection.BeginTransaction(IsolationLevel.Serializable)
@@ -152,8 +152,8 @@ Partial Public NotInheritable Class SilaWebPrints
         SilaReportStudioService.Demand(context)
         Dim result As New JArray()
         Using SilaReportStudioService.EnterActor(context)
-            If context.ReportAllowed("BarMakhzonHaraka") AndAlso SilaInventoryReportQueryPolicy.CanViewCosts() AndAlso SilaModuleAccessService.ScopeAvailable("Inventory") Then result.Add(ComparisonEntry("inventory_cost_reconciliation"))
-            If context.ReportAllowed("BarFatoraHaraka") AndAlso context.ReportAllowed("BarQaidHaraka") AndAlso SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then result.Add(ComparisonEntry("sales_vs_selected_account"))
+            If context.ReportAllowed("BarMakhzonHaraka") AndAlso SilaInventoryReportQueryPolicy.CanViewCosts() AndAlso VelratoModuleAccessService.ScopeAvailable("Inventory") Then result.Add(ComparisonEntry("inventory_cost_reconciliation"))
+            If context.ReportAllowed("BarFatoraHaraka") AndAlso context.ReportAllowed("BarQaidHaraka") AndAlso VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then result.Add(ComparisonEntry("sales_vs_selected_account"))
         End Using
         SilaReportStudioService.Demand(context)
         Return result
@@ -208,7 +208,7 @@ Partial Public NotInheritable Class SilaWebPrints
         Dim costId = NativeReportId(args, "tree_cost_id"), projectId = NativeReportId(args, "project_id"), branchId = NativeReportId(args, "branch_id")
         Dim raw As DataTable, scope As String
         If key = "inventory_cost_reconciliation" Then
-            raw = SilaNativeInventoryCostReconciliation.Read(context, fromDate.Value, toDate.Value, NativeReportId(args, "item_id"), NativeReportId(args, "store_id"), costId, projectId, branchId, cancellation)
+            raw = VelratoNativeInventoryCostReconciliation.Read(context, fromDate.Value, toDate.Value, NativeReportId(args, "item_id"), NativeReportId(args, "store_id"), costId, projectId, branchId, cancellation)
             scope = CStr(raw.ExtendedProperties("ScopeLabel")) & " — " & CStr(entry("notes")(0))
         Else
             Using comparison = SilaNativeSalesAccountComparison.Read(context, fromDate.Value, toDate.Value, NativeReportId(args, "account_id"), costId, projectId, branchId, NativeReportId(args, "currency_id"), cancellation)
@@ -241,7 +241,7 @@ Partial Public NotInheritable Class SilaWebPrints
         Using SilaReportStudioService.EnterActor(context)
             ' Without permission to view amounts, the catalog is empty, including the entries that
             ' would otherwise be appended below.
-            If Not SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then Return result
+            If Not VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then Return result
             If context.ReportAllowed("BarTreeMelsavel") Then result.Add(NativeBalanceEntry(False))
             If context.ReportAllowed("BarTreeMelsavel_Madenon") Then result.Add(NativeBalanceEntry(True))
         End Using

@@ -92,7 +92,7 @@ Partial Public NotInheritable Class SilaWebPrints
         Using Activator = SilaReportStudioService.EnterActor(context)
         ' The amount permission is checked inside the actor scope, so it applies to the requesting
         ' user.
-        If Not SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then _
+        If Not VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then _
             Throw New UnauthorizedAccessException("لا توجد صلاحية عرض المبالغ.")
         Dim treeId = NativeReportId(args, "tree_id"), level As Integer = 0, rootId As Long = 0
         Dim filterCurrency = NativeReportId(args, "curr_id"), baseCurr As Long, currentName As String
@@ -380,7 +380,7 @@ Partial Public NotInheritable Class SilaWebPrints
         Dim sample = TryCast(report.DataSource, DataTable)
         If sample Is Nothing OrElse sample.Rows.Count = 0 Then _
             Throw New InvalidOperationException("مصدر معاينة القالب فارغ.")
-        Dim infoTable = SilaBranchInfoProvider.ReadInfoCaptured(
+        Dim infoTable = VelratoBranchInfoProvider.ReadInfoCaptured(
             If(sample.Columns.Contains("BranchID"), sample.Rows(0)("BranchID"), Nothing), source)
         If infoTable.Rows.Count <> 1 Then _
             Throw New InvalidOperationException("رأس المنشأة غير متاح من الشركة الملتقطة.")

@@ -92,7 +92,7 @@ Partial Public NotInheritable Class SilaWebPrints
 
         Catch ex As Exception
             Dim rej = TryCast(ex, SilaWebRejection)
-            SilaFailureDiagnostics.Capture(ex, "SilaWebPrints.Job", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "SilaWebPrints.Job", "", Nothing)
             ' Rejections keep their own code and access denials map to WEB_PERMISSION_DENIED.
             ' Anything else becomes WEB_PRINT_FAILED_ plus the exception type name, cut to 150
             ' characters below.

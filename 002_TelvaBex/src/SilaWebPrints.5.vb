@@ -231,7 +231,7 @@ Partial Public NotInheritable Class SilaWebPrints
         Dim report = New RptTreeHaraka
         ApplyStoredLayout(cs, report, "RptTreeHaraka", 0L)
         report.DataSource = rows
-        Dim branchData = SilaBranchInfoProvider.ReadInfoCaptured(user.StatementBranchID.ToString(CultureInfo.InvariantCulture), cs)
+        Dim branchData = VelratoBranchInfoProvider.ReadInfoCaptured(user.StatementBranchID.ToString(CultureInfo.InvariantCulture), cs)
         Dim branchRow = If(branchData IsNot Nothing AndAlso branchData.Rows.Count > 0, branchData.Rows(0), Nothing)
         Dim logoBox = TryCast(report.FindControl("Logo", True), XRPictureBox)
         If logoBox IsNot Nothing Then

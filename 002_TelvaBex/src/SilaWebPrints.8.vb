@@ -312,7 +312,7 @@ Partial Public NotInheritable Class SilaWebPrints
         Dim branchId As Object = Nothing
         ' A missing or null BranchID is passed on as an empty string.
         If data IsNot Nothing AndAlso data.Rows.Count > 0 AndAlso data.Columns.Contains("BranchID") Then branchId = data.Rows(0)("BranchID")
-        Dim dt = SilaBranchInfoProvider.ReadInfo(If(branchId Is Nothing OrElse IsDBNull(branchId), "", Convert.ToString(branchId, Globalization.CultureInfo.InvariantCulture)))
+        Dim dt = VelratoBranchInfoProvider.ReadInfo(If(branchId Is Nothing OrElse IsDBNull(branchId), "", Convert.ToString(branchId, Globalization.CultureInfo.InvariantCulture)))
         If dt Is Nothing OrElse dt.Rows.Count <= 0 Then Return Nothing
         Return dt.Rows(0)
     End Function

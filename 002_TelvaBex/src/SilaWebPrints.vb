@@ -88,12 +88,12 @@ Partial Public NotInheritable Class SilaWebPrints
         SilaReportStudioService.DemandCurrentAuthority(context)
         Dim result As New JArray()
         Using SilaReportStudioService.EnterActor(context)
-            If Not SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then Return result
+            If Not VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then Return result
             ' Each entry needs its own report right. The fixed-asset reports also need the
             ' FixedAssets scope, and all five of them are added or skipped together.
             If context.ReportAllowed("BarMezanAlmoraja") Then result.Add(NativeFinancialEntry("trial_balance"))
             If context.ReportAllowed("BarFixedAssetReports") AndAlso
-               SilaModuleAccessService.ScopeAvailable("FixedAssets") Then
+               VelratoModuleAccessService.ScopeAvailable("FixedAssets") Then
                 For Each key In {
                     "fixed_asset_summary", "fixed_asset_card_report", "fixed_asset_stored",
                     "fixed_asset_disposals", "fixed_asset_reconciliation"

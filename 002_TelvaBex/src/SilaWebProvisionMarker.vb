@@ -286,7 +286,7 @@ Friend NotInheritable Class SilaWebAutoUpkeep
                 ' A failed result starts the 24-hour wait for this database.
                 If Not result.Ok Then SilaWebProvisionMarker.WriteFailedAttempt(database, dataSource, result.Message)
                 LastDecision = "provision " & If(result.Ok, "ok", "failed")
-                SilaWebEvents.Add(If(result.Ok,
+                VelratoWebEvents.Add(If(result.Ok,
                     "ربطت «خدمات سيلا» الشركة بخادم سيلا ويب تلقائيًا.",
                     "تعذر على «خدمات سيلا» ربط الشركة بالخادم: " & result.Message & " تعيد المحاولة بعد يوم."))
                 ' بعد الربط الناجح: تشغيل صيانة النفق فورًا.
@@ -307,12 +307,12 @@ Friend NotInheritable Class SilaWebAutoUpkeep
         Try
             ' Without a database name there is no company log to write to.
             If database <> "" Then
-                SilaServicePaths.WriteLog("company-" & SilaServicePaths.CompanyKey(database),
+                VelratoServicePaths.WriteLog("company-" & VelratoServicePaths.CompanyKey(database),
                     "SILA_WEB_AUTO_PROVISION " & LastDecision)
                 ' Only "applied" and "failed" are logged. Other outcomes, such as an up-to-date
                 ' contract or another device, are left out of the log.
                 If contractOutcome = "applied" OrElse contractOutcome = "failed" Then
-                    SilaServicePaths.WriteLog("company-" & SilaServicePaths.CompanyKey(database),
+                    VelratoServicePaths.WriteLog("company-" & VelratoServicePaths.CompanyKey(database),
                         "SILA_WEB_CONTRACT_UPDATE " & contractOutcome)
                 End If
             End If

@@ -287,7 +287,7 @@ Public NotInheritable Class SilaWebRepository
 
     Public Function Users() As DataTable
         Dim seats As Boolean
-        Using c = Open() : seats = SilaWebSeats.HasSeatColumns(c, Nothing) : End Using
+        Using c = Open() : seats = VelratoWebSeats.HasSeatColumns(c, Nothing) : End Using
         ' Each overflow flag is set when access is on and its overflow bit is set, or when access
         ' is off and a matching seat_none audit row exists from the last 7 days. Without seat
         ' columns the same column names come back as constant 0, so callers see one shape.
@@ -313,7 +313,7 @@ Public NotInheritable Class SilaWebRepository
             ' Only open sessions are stamped, so earlier revocation times and revokers are kept.
             If Not enabled Then VelratoStoreRepository.Exec(c, tx, "UPDATE sila_web.Session SET RevokedUtc=SYSUTCDATETIME(),RevokedBy=@a WHERE UserNo=@u AND RevokedUtc IS NULL", "@u", userNo, "@a", Actor)
             ' إقفال الويب يُقفل سيلا AI معه ويُفرغ حجز مقاعده
-            If Not enabled AndAlso SilaWebSeats.HasSeatColumns(c, tx) Then
+            If Not enabled AndAlso VelratoWebSeats.HasSeatColumns(c, tx) Then
                 VelratoStoreRepository.Exec(c, tx, "UPDATE sila_web.UserAccess SET AiEnabled=0,WebSeatUtc=NULL,AiSeatUtc=NULL,WebSeatOverflow=0,AiSeatOverflow=0 WHERE UserNo=@u", "@u", userNo)
             End If
             Audit(c, tx, If(enabled, "user_enable", "user_disable"), userNo.ToString(Globalization.CultureInfo.InvariantCulture))
@@ -326,7 +326,7 @@ Public NotInheritable Class SilaWebRepository
         If userNo <= 0 Then Throw New ArgumentException("اختر مستخدمًا حقيقيًا؛ المسؤول الافتراضي لا يدخل من الويب")
         Using c = Open(), tx = c.BeginTransaction()
             DemandAdmin(c, tx)
-            If Not SilaWebSeats.HasSeatColumns(c, tx) Then Throw New InvalidOperationException("اضغط «تشغيل سيلا ويب» أولًا ليظهر خيار سيلا AI للمستخدمين.")
+            If Not VelratoWebSeats.HasSeatColumns(c, tx) Then Throw New InvalidOperationException("اضغط «تشغيل سيلا ويب» أولًا ليظهر خيار سيلا AI للمستخدمين.")
             ' The enable path takes HOLDLOCK on the web row, so web access cannot be turned off by
             ' another transaction before this one commits. Disabling AI has no such requirement.
             If enabled AndAlso Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM sila_web.UserAccess WITH(UPDLOCK,HOLDLOCK) WHERE UserNo=@u AND WebEnabled=1", "@u", userNo)) <> 1 Then Throw New InvalidOperationException("فعّل «سيلا ويب» للمستخدم أولًا؛ سيلا AI يعمل من داخل سيلا ويب.")
@@ -341,7 +341,7 @@ Public NotInheritable Class SilaWebRepository
     ''' <summary>تعليم المقعد «في الداخل الآن» لمستخدم مفعّل، ليُحتسب المقعد من الاستخدام الفعلي.</summary>
     Public Sub MarkUserSeat(userNo As Long, kind As String)
         Using c = Open()
-            If Not SilaWebSeats.HasSeatColumns(c, Nothing) Then Return
+            If Not VelratoWebSeats.HasSeatColumns(c, Nothing) Then Return
             ' Kind "Bot" marks the AI seat and anything else marks the web seat. A user without
             ' that access enabled is left unchanged. This runs without DemandAdmin and without a
             ' transaction.
@@ -360,7 +360,7 @@ Public NotInheritable Class SilaWebRepository
     ''' <summary>لقطة المقاعد الأخيرة: حدّ الباقة وإشغالها. يعود Nothing إن لم تكن أعمدة المقاعد موجودة.</summary>
     Public Function SeatSummary() As DataRow
         Using c = Open()
-            If Not SilaWebSeats.HasSeatColumns(c, Nothing) Then Return Nothing
+            If Not VelratoWebSeats.HasSeatColumns(c, Nothing) Then Return Nothing
             Dim t = VelratoStoreRepository.Table(c, Nothing, "SELECT SeatsRoute,SeatsWebTotal,SeatsWebFree,SeatsAiTotal,SeatsAiFree,SeatsOverflow,SeatsCheckedUtc FROM sila_web.Settings WHERE Id=1")
             ' Returns Nothing when the settings row is missing as well as when the seat columns
             ' are missing.
@@ -372,7 +372,7 @@ Public NotInheritable Class SilaWebRepository
     Public Function SeatHolderNames(kind As String) As List(Of String)
         Dim names As New List(Of String)
         Using c = Open()
-            If Not SilaWebSeats.HasSeatColumns(c, Nothing) Then Return names
+            If Not VelratoWebSeats.HasSeatColumns(c, Nothing) Then Return names
             Dim sql = If(kind = "Bot", "SELECT u.UserName FROM sila_web.UserAccess a JOIN dbo.TblUser u ON u.UserNo=a.UserNo WHERE a.AiEnabled=1 AND a.AiSeatUtc IS NOT NULL ORDER BY a.UserNo",
                                        "SELECT u.UserName FROM sila_web.UserAccess a JOIN dbo.TblUser u ON u.UserNo=a.UserNo WHERE a.WebEnabled=1 AND a.WebSeatUtc IS NOT NULL ORDER BY a.UserNo")
             For Each r As DataRow In VelratoStoreRepository.Table(c, Nothing, sql).Rows

@@ -123,7 +123,7 @@ Partial Public NotInheritable Class SilaWebRequests
             End If
             rejections.AddRange(review.Reasons)
         End If
-        Dim result = SilaJournalEntryService.SaveWebJournal(c, tx, draft, CInt(user.UserNo), shiftHint)
+        Dim result = VelratoJournalEntryService.SaveWebJournal(c, tx, draft, CInt(user.UserNo), shiftHint)
         TagJournal(c, tx, result.QaidID, dims.BranchID, lineDims, False)
         Dim posted As Boolean = False
         ' The journal is posted only for intent "post" with no review reasons. Otherwise it stays

@@ -198,7 +198,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If Not canPostHere Then Throw New SilaWebRejection("WEB_EDIT_POSTED_IN_DESKTOP", "document_id")
             Demand(user, postPerm, actionField)
             ' تعديل المرحّل يُعيِّره المستخدم أولًا ثم يُجدِّده
-            SilaInvoiceDocumentLifecycleService.SuspendWithin(c, tx, target.DocumentID, target.SheetID, user.UserNo)
+            VelratoInvoiceDocumentLifecycleService.SuspendWithin(c, tx, target.DocumentID, target.SheetID, user.UserNo)
             applyPosted = True
         ElseIf postRequested Then
             If Not canPostHere Then Throw New SilaWebRejection("WEB_APPROVE_IN_DESKTOP", actionField)
@@ -339,10 +339,10 @@ Partial Public NotInheritable Class SilaWebRequests
                                        target.Waiting, SkipBalances(c, tx))
         ElseIf IsMarbleInvoice(target) Then
             RunAsWebUser(c, tx, user, user.ConnectionString, Sub()
-                                                                 SilaInvoiceDocumentLifecycleService.Delete(c, tx, target.DocumentID, target.SheetID, user.UserNo)
+                                                                 VelratoInvoiceDocumentLifecycleService.Delete(c, tx, target.DocumentID, target.SheetID, user.UserNo)
                                                              End Sub, "WEB_MARBLE_REJECTED")
         Else
-            SilaInvoiceDocumentLifecycleService.Delete(c, tx, target.DocumentID, target.SheetID, user.UserNo, Nothing, Nothing, Nothing)
+            VelratoInvoiceDocumentLifecycleService.Delete(c, tx, target.DocumentID, target.SheetID, user.UserNo, Nothing, Nothing, Nothing)
         End If
         SilaInvoiceEntryService.ApplyWebCarStateForDocument(c, tx, CInt(user.UserNo), target.SheetID, target.DocumentID,
                                                             SilaInvoiceEntryService.WebCarStateMode.Deleted)

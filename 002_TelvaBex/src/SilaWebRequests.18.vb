@@ -117,7 +117,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 Convert.ToInt64(NumberOf(pairRow, "I"))))
         Next
         Dim lineDims As List(Of DocDims) = JournalLineDims(c, tx, user, body, dims, draft, existingPairs)
-        Dim response As SilaJournalEntrySaveResult = SilaJournalEntryService.ReplaceWebJournal(
+        Dim response As SilaJournalEntrySaveResult = VelratoJournalEntryService.ReplaceWebJournal(
             c, tx, CInt(doc.QaidID), doc.DocumentID, draft, CInt(user.UserNo))
         ' Dimension tagging is forced when the header had a branch or any old line carried a
         ' project pair other than (0,0).
@@ -176,7 +176,7 @@ Partial Public NotInheritable Class SilaWebRequests
                     End Using
                 End Sub, "WEB_MANUFACTURING_REJECTED")
         ElseIf doc.Kind = 1 OrElse doc.Kind = 2 OrElse doc.Kind = 3 Then
-            SilaInvoiceDocumentLifecycleService.SuspendWithin(
+            VelratoInvoiceDocumentLifecycleService.SuspendWithin(
                 c, tx, doc.DocumentID, doc.SheetID, user.UserNo)
         ElseIf doc.Kind = 5 OrElse doc.Kind = 13 OrElse doc.Kind = 17 OrElse doc.Kind = 18 Then
             ' These kinds are suspended by setting the waiting flag directly, with edit user and

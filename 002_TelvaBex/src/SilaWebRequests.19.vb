@@ -11,7 +11,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Try
             ' If the licence probe throws, the module is treated as unlicensed, so the user is
             ' denied access and the request does not fail.
-            licensed = SilaModuleAccessService.ScopeAvailable("Accounting")
+            licensed = VelratoModuleAccessService.ScopeAvailable("Accounting")
         Catch
             licensed = False
         End Try
@@ -173,7 +173,7 @@ Partial Public NotInheritable Class SilaWebRequests
         draft.SaveToken = CType(request("RequestID"), Guid)
         Dim result As SilaFinancialTxnResult
         Using BeginShiftUserScope(c, tx, user.ConnectionString, user)
-            result = SilaFinancialTxnService.Save(user.ConnectionString, draft, user.UserNo, approve, user.Dims.CurrentBranchID, FinancialTxnRightsOf(user), False)
+            result = VelratoFinancialTxnService.Save(user.ConnectionString, draft, user.UserNo, approve, user.Dims.CurrentBranchID, FinancialTxnRightsOf(user), False)
         End Using
         Dim savedOutcome = FinancialTxnOutcome(result)
         If offline IsNot Nothing Then
@@ -247,7 +247,7 @@ Partial Public NotInheritable Class SilaWebRequests
         draft.DocumentDate = Convert.ToDateTime(current.Header("DocumentDate"), CultureInfo.InvariantCulture)
         Dim result As SilaFinancialTxnResult
         Using BeginShiftUserScope(c, tx, user.ConnectionString, user)
-            result = SilaFinancialTxnService.Save(user.ConnectionString, draft, user.UserNo, approve, user.Dims.CurrentBranchID, FinancialTxnRightsOf(user), False)
+            result = VelratoFinancialTxnService.Save(user.ConnectionString, draft, user.UserNo, approve, user.Dims.CurrentBranchID, FinancialTxnRightsOf(user), False)
         End Using
         Return FinancialTxnOutcome(result)
     End Function
@@ -267,16 +267,16 @@ Partial Public NotInheritable Class SilaWebRequests
             If action = "approve" Then
                 ' Only approve runs on this connection and transaction. The other actions are
                 ' given the connection string.
-                result = SilaFinancialTxnService.ApproveInTransaction(c, tx, document.SheetID, document.DocumentID, user.UserNo, rights)
+                result = VelratoFinancialTxnService.ApproveInTransaction(c, tx, document.SheetID, document.DocumentID, user.UserNo, rights)
                 historyText = "اعتماد من سيلا ويب"
             ElseIf action = "cancel" Then
-                result = SilaFinancialTxnService.Unapprove(connection, document.SheetID, document.DocumentID, user.UserNo, rights, False)
+                result = VelratoFinancialTxnService.Unapprove(connection, document.SheetID, document.DocumentID, user.UserNo, rights, False)
                 historyText = "إلغاء اعتماد من سيلا ويب"
             ElseIf action = "delete" Then
-                result = SilaFinancialTxnService.Delete(connection, document.SheetID, document.DocumentID, user.UserNo, rights, False)
+                result = VelratoFinancialTxnService.Delete(connection, document.SheetID, document.DocumentID, user.UserNo, rights, False)
                 historyText = "حذف من سيلا ويب"
             ElseIf action = "lock" OrElse action = "unlock" Then
-                result = SilaFinancialTxnService.SetLock(connection, document.SheetID, document.DocumentID, user.UserNo, action = "lock", rights, False)
+                result = VelratoFinancialTxnService.SetLock(connection, document.SheetID, document.DocumentID, user.UserNo, action = "lock", rights, False)
                 historyText = If(action = "lock", "قفل من سيلا ويب", "فتح قفل من سيلا ويب")
             Else
                 Throw New SilaWebRejection("WEB_KIND_NOT_AVAILABLE", "kind")

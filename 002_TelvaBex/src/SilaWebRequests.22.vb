@@ -215,7 +215,7 @@ Partial Public NotInheritable Class SilaWebRequests
             .Item("HideItem") = 0
         End With
         ' === This delegates all accepted item defaults to the normal item-card lifecycle.
-        Dim created As VelratoItemCreationResult = SilaItemCreationService.CreateItemWithinTransaction(request0, c, tx)
+        Dim created As VelratoItemCreationResult = VelratoItemCreationService.CreateItemWithinTransaction(request0, c, tx)
         If Not created.IsSuccess Then Throw ItemFailure(created)
         ' Slabs need the new ItemID, so they are applied only after creation succeeds, still
         ' inside the same transaction.

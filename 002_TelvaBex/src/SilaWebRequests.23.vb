@@ -34,7 +34,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' typed results are mapped to web rejections below. A duplicate name is reused
         ' only when the matching row is active and not deleted.
         Dim r As VelratoItemMasterSaveResult =
-            SilaItemMasterDataService.SaveCategoryWithinTransaction(New VelratoItemCategoryLookup With {
+            VelratoItemMasterDataService.SaveCategoryWithinTransaction(New VelratoItemCategoryLookup With {
                 .CategoryID = 0L, .CategoryCode = "", .CategoryName = name, .ParentCategoryID = parentId,
                 .SortOrder = 0, .IsActive = True, .TalabyaPrinter = "", .BarPrinter = ""},
                 c, tx, user.UserNo)
@@ -351,7 +351,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If idv > 0 AndAlso idv <> own Then picks.Add(idv)
         Next
         ' A zero return is reported as unchanged.
-        Dim ub As Integer = SilaBranchService.SaveUserBranchesWithin(c, tx, uno, picks, user.UserNo)
+        Dim ub As Integer = VelratoBranchService.SaveUserBranchesWithin(c, tx, uno, picks, user.UserNo)
         Dim uName As String = TextOf(dt.Rows(0), "UserName")
         Return New Outcome With {.State = "done", .SheetID = 0L, .DocumentID = uno, .DocumentNo = uno.ToString(System.Globalization.CultureInfo.InvariantCulture),
             .Posted = True, .ResultCode = If(ub = 0, "unchanged", "updated"),

@@ -117,7 +117,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If Not user.Dims.BranchesOn Then Throw New SilaWebRejection("WEB_BRANCHES_OFF", "kind")
         If Not ObjectExists(c, tx, "dbo.TblBranch") Then Throw New SilaWebRejection("WEB_KIND_NOT_AVAILABLE", "kind")
 
-        Dim record As New SilaBranchRecord()
+        Dim record As New VelratoBranchRecord()
         If update Then
             RequireRecordEdit(c, tx, user, "branch_id")
             record.BranchID = Id(body, "branch_id", "branch_id", True)
@@ -202,11 +202,11 @@ Partial Public NotInheritable Class SilaWebRequests
             Throw New SilaWebRejection("WEB_BRANCH_NUMBER_TAKEN", "number")
         End If
 
-        Dim result As SilaBranchSaveResult
+        Dim result As VelratoBranchSaveResult
         Try
             ' ArgumentException and DBConcurrencyException from the service become client
             ' rejections. Any other exception propagates.
-            result = SilaBranchService.SaveBranchWithin(c, tx, record, user.UserNo, False)
+            result = VelratoBranchService.SaveBranchWithin(c, tx, record, user.UserNo, False)
         Catch ex As ArgumentException
             Throw New SilaWebRejection("WEB_BRANCH_INVALID", "name")
         Catch ex As DBConcurrencyException
@@ -325,7 +325,7 @@ Partial Public NotInheritable Class SilaWebRequests
             End Sub
         ' The current filter group and classification are passed back unchanged, so the update
         ' does not move the item.
-        Dim saved = SilaItemCreationService.UpdateItemWithinTransaction(New SilaItemUpdateRequest() With {
+        Dim saved = VelratoItemCreationService.UpdateItemWithinTransaction(New VelratoItemUpdateRequest() With {
             .ItemID = itemId,
             .ItemFilterGroupID = If(IsDBNull(row("ItemFilterGroupID")), CType(Nothing, Long?), Convert.ToInt64(row("ItemFilterGroupID"))),
             .ItemFilterClassificationID = If(IsDBNull(row("ItemFilterClassificationID")), CType(Nothing, Long?), Convert.ToInt64(row("ItemFilterClassificationID"))),

@@ -26,7 +26,7 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Function DeviceFingerprintOrEmpty() As String
         ' An InvalidOperationException gives "", which WhatsAppDispatcherReady treats as not
         ' ready.
-        Try : Return SilaWhatsAppRuntimeComposition.CurrentDeviceFingerprint()
+        Try : Return VelratoWhatsAppRuntimeComposition.CurrentDeviceFingerprint()
         Catch ex As InvalidOperationException : Return "" : End Try
     End Function
     Private Shared Function WhatsAppEntitled() As Boolean
@@ -100,11 +100,11 @@ Partial Public NotInheritable Class SilaWebRequests
             If Not SMS_Sender.IsValidSmsMobileNo(mobile) Then Throw New SilaWebRejection("WEB_MESSAGE_PHONE_INVALID", "account_id")
             Return mobile
         End If
-        If SilaWhatsAppE164.IsMissingAccountPhone(acc.CountryCode, acc.MobileNo) Then
+        If VelratoWhatsAppE164.IsMissingAccountPhone(acc.CountryCode, acc.MobileNo) Then
             Throw New SilaWebRejection("WEB_MESSAGE_NO_PHONE", "account_id")
         End If
         Try
-            Return SilaWhatsAppE164.Normalize(SilaWhatsAppCenterPresenter.NormalizePhone(acc.CountryCode, acc.MobileNo))
+            Return VelratoWhatsAppE164.Normalize(SilaWhatsAppCenterPresenter.NormalizePhone(acc.CountryCode, acc.MobileNo))
         Catch ex As Exception When Not TypeOf ex Is SilaWebRejection
             Throw New SilaWebRejection("WEB_MESSAGE_PHONE_INVALID", "account_id")
         End Try
@@ -154,7 +154,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 .RequestId = requestId, .RecipientE164 = recipient, .Text = message,
                 .MessageKind = SilaWhatsAppCenterPresenter.MessageKindForAttachment(attachment),
                 .SourceKind = sourceKind, .SourceId = sourceId,
-                .CreatingDeviceFingerprint = SilaWhatsAppRuntimeComposition.CurrentDeviceFingerprint(),
+                .CreatingDeviceFingerprint = VelratoWhatsAppRuntimeComposition.CurrentDeviceFingerprint(),
                 .UserId = user.UserNo, .Attachment = attachment}).OutboxId
         Catch ex As InvalidOperationException When ex.Message.StartsWith("SILA_WHATSAPP_D", StringComparison.Ordinal)
             Throw New SilaWebRejection("WEB_WHATSAPP_NOT_CONFIGURED", "channel")

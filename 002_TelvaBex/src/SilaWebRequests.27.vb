@@ -405,7 +405,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' profit-and-loss account then rejects.
         If Not user.Dims.ProjectRequired OrElse d.ProjectID > 0 Then Return
         For Each account In accounts
-            If account > 0 AndAlso SilaAccountClassifier.IsProfitAndLoss(
+            If account > 0 AndAlso VelratoAccountClassifier.IsProfitAndLoss(
                    SilaAccountClassService.ResolveClassFor(user.ConnectionString, account)) Then
                 Throw New SilaWebRejection("WEB_PROJECT_REQUIRED", field)
             End If

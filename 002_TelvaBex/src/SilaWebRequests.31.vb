@@ -27,7 +27,7 @@ Partial Public NotInheritable Class SilaWebRequests
                                      CType(New JValue(expiryLine.Value.ToString("yyyy-MM-dd",
                                                                                 Globalization.CultureInfo.InvariantCulture)), JToken),
                                      JValue.CreateNull())),
-                New JProperty("serials", New JArray(SilaImportValueParser.SplitMultiValues(row.GetText("SerialNumbers")).Cast(Of Object)().ToArray()))
+                New JProperty("serials", New JArray(VelratoImportValueParser.SplitMultiValues(row.GetText("SerialNumbers")).Cast(Of Object)().ToArray()))
             )
         ElseIf setup.Key = "count_lines" Then
             ' A count line needs an item and a unit. The physical quantity
@@ -225,7 +225,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' and the save stops here.
         Dim held As New HashSet(Of String)(preview.NewValues.Select(Function(v) v.Key),
                                            StringComparer.Ordinal)
-        Dim snapshot As VelratoItemCategoryHierarchySnapshot = SilaItemCategoryHierarchyService.Load(c, tx)
+        Dim snapshot As VelratoItemCategoryHierarchySnapshot = VelratoItemCategoryHierarchyService.Load(c, tx)
         Dim confirmPreview As New SilaImportLookupPreview()
         SilaItemImportProfile.AddCategoryPreview(saveable, New SilaItemCategoryPathResolver(snapshot), confirmPreview)
         ' The category check is run again here, inside the transaction, against a category
@@ -257,7 +257,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Try
                 Dim categoryID As Long = SilaItemImportProfile.EnsureCategory(row, categories,
                     snapshot, created, c, tx, context.SaveUser, createdCategories)
-                Dim result As VelratoItemCreationResult = SilaItemCreationService.CreateItemWithinTransaction(
+                Dim result As VelratoItemCreationResult = VelratoItemCreationService.CreateItemWithinTransaction(
                     ImportItemRequest(row, categoryID, context, currencies), c, tx)
                 If result.IsSuccess Then
                     ' After the loop this holds the id of the last item created, which becomes
@@ -368,8 +368,8 @@ Partial Public NotInheritable Class SilaWebRequests
         Next
         tx.Save("SilaWebImport")
         ' The numbering lock is taken before any number is chosen or tested in the loop below.
-        SilaTreeImportProfile.AcquireNumberingLock(c, tx)
-        Dim columns As HashSet(Of String) = SilaTreeImportProfile.ExistingColumns(c, tx)
+        VelratoTreeImportProfile.AcquireNumberingLock(c, tx)
+        Dim columns As HashSet(Of String) = VelratoTreeImportProfile.ExistingColumns(c, tx)
         ' Each row keeps its own parent; a row without one is filed under
         ' the parent set in the context.
         Dim accounts As VelratoImportAccountLookup = VelratoImportAccountLookup.Load(c, tx)
@@ -378,8 +378,8 @@ Partial Public NotInheritable Class SilaWebRequests
         For Each row In saveable
             Dim parentId As Long = If(row.ResolvedIds.ContainsKey("ParentID"),
                                       row.GetResolvedId("ParentID"), context.TreeParentID)
-            Dim problem As String = SilaTreeImportProfile.CheckParentById(c, tx, parentId)
-            Dim parent As SilaImportAccountInfo = accounts.ById(parentId)
+            Dim problem As String = VelratoTreeImportProfile.CheckParentById(c, tx, parentId)
+            Dim parent As VelratoImportAccountInfo = accounts.ById(parentId)
             ' Parent id 0 stands for the top level and needs no parent record.
             If problem = "" AndAlso parentId <> 0 AndAlso parent Is Nothing Then
                 problem = "الحساب الرئيسي غير موجود."
@@ -395,21 +395,21 @@ Partial Public NotInheritable Class SilaWebRequests
             ' one and that number is still unused; otherwise it takes the
             ' next free number of the mode.
             Dim number As SilaTreeNumbering.Result
-            Dim fileNumber As String = SilaImportValueParser.NormalizeDigits(row.GetText("TreeNum"))
+            Dim fileNumber As String = VelratoImportValueParser.NormalizeDigits(row.GetText("TreeNum"))
             If row.GetResolvedId("KeepNumber") = 1 AndAlso fileNumber <> "" AndAlso
-               Not SilaTreeImportProfile.NumberExists(c, tx, fileNumber) Then
+               Not VelratoTreeImportProfile.NumberExists(c, tx, fileNumber) Then
                 ' The file's own number, with the parent's prefix as the
                 ' file shows it.
                 number = New SilaTreeNumbering.Result() With {
                     .TreeNum = fileNumber,
                     .TreeNumDoted = If(parentNum = "", fileNumber, parentNum & "-" & fileNumber.Substring(parentNum.Length))}
             Else
-                number = SilaTreeImportProfile.NextNumberFor(c, tx, parentId, parentNum, context.TreeNumberingMode)
+                number = VelratoTreeImportProfile.NextNumberFor(c, tx, parentId, parentNum, context.TreeNumberingMode)
             End If
             ' Both the kept number and the generated number pass this test. A failure here
             ' ends the request with a rejection instead of a per-row error.
-            If Not SilaTreeImportProfile.IsValidNumber(number.TreeNum) OrElse
-               SilaTreeImportProfile.NumberExists(c, tx, number.TreeNum) Then
+            If Not VelratoTreeImportProfile.IsValidNumber(number.TreeNum) OrElse
+               VelratoTreeImportProfile.NumberExists(c, tx, number.TreeNum) Then
                 Throw New SilaWebRejection("WEB_ACCOUNT_NUMBER_INVALID", "rows")
             End If
             ' A child account is drawn one level below its parent and takes
@@ -421,7 +421,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' A null context type is stored as an empty string.
             Dim treeType As String = If(parentId = context.TreeParentID OrElse parent Is Nothing,
                                         If(context.TreeType, ""), parent.TreeType)
-            Dim savedId As Long = SilaTreeImportProfile.InsertAccountCore(
+            Dim savedId As Long = VelratoTreeImportProfile.InsertAccountCore(
                 c, tx, columns, parentId, treeLevel, number, row.GetText("TreeName"),
                 treeType, context.SysCurrID, context.SaveUser, row, row.GetResolvedId("TreeCostID"))
             ' After the loop this holds the id of the last account inserted, which the history

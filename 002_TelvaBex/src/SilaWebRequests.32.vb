@@ -132,12 +132,12 @@ Partial Public NotInheritable Class SilaWebRequests
         DemandBranchVisible(c, tx, user, header)
         DemandInvoiceVisible(c, tx, user, header)
         Dim formType = CInt(NumberOf(header, "FormType"))
-        If Not SilaOrderWorkflowChain.IsOrderType(formType) Then Throw New SilaWebRejection("WEB_NOT_AN_ORDER", "document_id")
+        If Not VelratoOrderWorkflowChain.IsOrderType(formType) Then Throw New SilaWebRejection("WEB_NOT_AN_ORDER", "document_id")
         Dim permitted As Boolean = False
         ' A target kind is passed only by document creation. For lifecycle commands it is 0, so
         ' the access and owner checks always apply.
         If targetKind > 0 Then
-            Dim targetBook = SilaOrderDocumentFactory.TargetBookType(formType, CType(targetKind, SilaDocumentLinkKind))
+            Dim targetBook = VelratoOrderDocumentFactory.TargetBookType(formType, CType(targetKind, SilaDocumentLinkKind))
             Dim createPerm = If(targetBook > 0, SilaPermissionCatalog.DocumentPermissionKey(targetBook, "create"), "")
             Dim fromOrderPerm = If(targetBook > 0, SilaOrderWorkflowHost.PermissionKey(targetBook, "fromorder"), "")
             permitted = createPerm <> "" AndAlso fromOrderPerm <> "" AndAlso
@@ -200,13 +200,13 @@ Partial Public NotInheritable Class SilaWebRequests
                         ' permit undoes only the permit work, and the confirmation made by the
                         ' service above stays.
                         tx.Save("OrderAutoPermit")
-                        Dim permit = SilaOrderDocumentFactory.EnsurePendingPermit(c, tx, target.SheetID, target.DocumentID, user.UserNo)
+                        Dim permit = VelratoOrderDocumentFactory.EnsurePendingPermit(c, tx, target.SheetID, target.DocumentID, user.UserNo)
                         If permit.Created Then
                             Dim permitRef = If(permit.DocumentNo <> "", permit.DocumentNo, permit.TargetFatoraID.ToString(System.Globalization.CultureInfo.InvariantCulture))
                             ' Kind 18 is worded as a receipt permit and every other kind as a
                             ' delivery permit.
                             note = "أُنشئ إذن " & If(target.Kind = 18, "استلام", "تسليم") & " معلّق رقم [ " & permitRef & " ] بانتظار أمين المخزن."
-                            SilaOrderDocumentFactory.WriteHistory(c, tx, target.SheetID, target.DocumentID, user.UserNo, "إنشاء إذن تلقائي", "إنشاء إذن " & If(target.Kind = 18, "استلام", "تسليم") & " معلّق رقم: [ " & permitRef & " ] من سيلا ويب")
+                            VelratoOrderDocumentFactory.WriteHistory(c, tx, target.SheetID, target.DocumentID, user.UserNo, "إنشاء إذن تلقائي", "إنشاء إذن " & If(target.Kind = 18, "استلام", "تسليم") & " معلّق رقم: [ " & permitRef & " ] من سيلا ويب")
                         Else
                             ' The permit was not created, so any partial writes are discarded and
                             ' the factory's message becomes the note.
@@ -226,7 +226,7 @@ Partial Public NotInheritable Class SilaWebRequests
                         Dim workOrderId As Long = SilaOrderWorkOrderService.EnsureForOrder(c, tx, target.SheetID, target.DocumentID, user.UserNo)
                         If workOrderId > 0 Then
                             workOrderNote = "أُنشئ أمر عمل مرتبط رقم [ " & workOrderId.ToString(System.Globalization.CultureInfo.InvariantCulture) & " ] بانتظار تسجيل الإنتاج."
-                            SilaOrderDocumentFactory.WriteHistory(c, tx, target.SheetID, target.DocumentID, user.UserNo, "إنشاء أمر عمل", "إنشاء أمر عمل مرتبط بأمر البيع رقم: [ " & workOrderId.ToString(System.Globalization.CultureInfo.InvariantCulture) & " ] من سيلا ويب")
+                            VelratoOrderDocumentFactory.WriteHistory(c, tx, target.SheetID, target.DocumentID, user.UserNo, "إنشاء أمر عمل", "إنشاء أمر عمل مرتبط بأمر البيع رقم: [ " & workOrderId.ToString(System.Globalization.CultureInfo.InvariantCulture) & " ] من سيلا ويب")
                         Else
                             tx.Rollback("OrderWorkOrder")
                         End If
@@ -319,8 +319,8 @@ Partial Public NotInheritable Class SilaWebRequests
         ' Passing the target kind lets the create and from-order permissions on the target book
         ' replace the access and owner checks.
         Dim source = LoadOrderDocument(c, tx, user, body, CInt(targetKind))
-        If Not SilaOrderWorkflowSettings.IsActiveFor(c, tx, source.SheetID) Then Throw New SilaWebRejection("WEB_ORDER_WORKFLOW_OFF", "document_id")
-        Dim settings = SilaOrderWorkflowSettings.ReadBook(c, tx, source.SheetID)
+        If Not VelratoOrderWorkflowSettings.IsActiveFor(c, tx, source.SheetID) Then Throw New SilaWebRejection("WEB_ORDER_WORKFLOW_OFF", "document_id")
+        Dim settings = VelratoOrderWorkflowSettings.ReadBook(c, tx, source.SheetID)
         ' Under the Both billing policy the client must choose received or ordered. Auto is
         ' refused here.
         If targetKind = SilaDocumentLinkKind.Bill AndAlso settings.BillingPolicy = VelratoOrderBillingPolicy.Both AndAlso basis = SilaOrderBillBasis.Auto Then Throw New SilaWebRejection("WEB_ORDER_BASIS_REQUIRED", "basis")
@@ -334,7 +334,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
         ' The target book type is derived from the workflow settings' book type, not from the
         ' order's own form type.
-        Dim targetBookType = SilaOrderDocumentFactory.TargetBookType(settings.BookType, targetKind)
+        Dim targetBookType = VelratoOrderDocumentFactory.TargetBookType(settings.BookType, targetKind)
         Dim permission = SilaPermissionCatalog.DocumentPermissionKey(targetBookType, "create")
         If targetBookType <= 0 OrElse permission = "" Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "target")
         Demand(user, permission, "target")
@@ -349,16 +349,16 @@ Partial Public NotInheritable Class SilaWebRequests
 
         Dim targetStopStock As Boolean? = Nothing
         If targetKind = SilaDocumentLinkKind.Bill Then
-            targetStopStock = SilaOrderDocumentFactory.BillBookNeedsStopStock(basis, settings.BillingPolicy, SilaOrderDocumentFactory.OrderUsesPermits(c, tx, source.SheetID, source.DocumentID))
+            targetStopStock = VelratoOrderDocumentFactory.BillBookNeedsStopStock(basis, settings.BillingPolicy, VelratoOrderDocumentFactory.OrderUsesPermits(c, tx, source.SheetID, source.DocumentID))
         End If
         ' Books sealed for this user are removed before any choice is made.
-        Dim eligibleBooks = SilaOrderDocumentFactory.TargetBooks(c, tx, targetBookType, 0L, targetStopStock, "") _
+        Dim eligibleBooks = VelratoOrderDocumentFactory.TargetBooks(c, tx, targetBookType, 0L, targetStopStock, "") _
                             .Where(Function(book) Not OrderSheetSealedForUser(c, tx, user, book.SheetID)).ToList()
         ' When a stop-stock bill book is required, the candidates shrink to the single configured
         ' permit-invoice book. "not_set" and an unavailable book are rejected with different
         ' codes.
         If targetStopStock.HasValue AndAlso targetStopStock.Value Then
-            Dim permitChoice = SilaOrderDocumentFactory.PermitInvoiceBookChoice(c, tx, targetBookType, eligibleBooks)
+            Dim permitChoice = VelratoOrderDocumentFactory.PermitInvoiceBookChoice(c, tx, targetBookType, eligibleBooks)
             If permitChoice.Code = "not_set" Then Throw New SilaWebRejection("WEB_ORDER_PERMIT_INVOICE_BOOK_NOT_SET", "target", New InvalidOperationException(permitChoice.Problem))
             If permitChoice.Book Is Nothing Then Throw New SilaWebRejection("WEB_ORDER_PERMIT_INVOICE_BOOK_UNAVAILABLE", "target", New InvalidOperationException(permitChoice.Problem))
             eligibleBooks = New List(Of VelratoOrderTargetBook) From {permitChoice.Book}
@@ -376,7 +376,7 @@ Partial Public NotInheritable Class SilaWebRequests
             targetBook = eligibleBooks(0)
         End If
 
-        Dim created = SilaOrderDocumentFactory.CreateFromSource(c, tx, New SilaOrderCreateRequest With {
+        Dim created = VelratoOrderDocumentFactory.CreateFromSource(c, tx, New VelratoOrderCreateRequest With {
             .SourceDocType = source.SheetID,
             .SourceFatoraID = source.DocumentID,
             .Kind = targetKind,

@@ -32,7 +32,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If priceByLine.ContainsKey(lineID) Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", at & ".line_id")
             priceByLine(lineID) = price
         Next
-        Dim result As VelratoOrderPricingResult = SilaOrderPricingService.PriceOrder(
+        Dim result As VelratoOrderPricingResult = VelratoOrderPricingService.PriceOrder(
           c, tx, target.SheetID, target.DocumentID, priceByLine, user.UserNo,
           Function(key) user.Can(key))
         ' A permission shortfall is checked before Done, so it surfaces as permission denied
@@ -62,7 +62,7 @@ Partial Public NotInheritable Class SilaWebRequests
       tx As SqlClient.SqlTransaction, user As WebUser, body As JObject,
       request As DataRow) As Outcome
         Allow(body, "", OrderProduceFields)
-        If Not SilaOrderWorkflowSettings.WorkOrdersActive(c, tx) Then
+        If Not VelratoOrderWorkflowSettings.WorkOrdersActive(c, tx) Then
             Throw New SilaWebRejection("WORK_ORDERS_INACTIVE", "kind")
         End If
         Dim estelamType As Integer = Id(body, "estelam_type", "estelam_type", False)
@@ -74,7 +74,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If target.Kind <> 17 Then
             Throw New SilaWebRejection("WEB_NOT_AN_ORDER", "document_id")
         End If
-        If Not SilaOrderWorkflowSettings.IsActiveFor(c, tx, target.SheetID) Then
+        If Not VelratoOrderWorkflowSettings.IsActiveFor(c, tx, target.SheetID) Then
             Throw New SilaWebRejection("WEB_ORDER_WORKFLOW_OFF", "document_id")
         End If
         Dim state As Integer =
@@ -147,9 +147,9 @@ Partial Public NotInheritable Class SilaWebRequests
             quantities(lineID) = Decimal.Round(qty * unitFactor, 3)
         Next
 
-        Dim settings As SilaOrderWorkflowSettings = SilaOrderWorkflowSettings.Read(c, tx)
+        Dim settings As VelratoOrderWorkflowSettings = VelratoOrderWorkflowSettings.Read(c, tx)
         Dim targets As List(Of VelratoOrderTargetBook) =
-          SilaOrderDocumentFactory.TargetBooks(c, tx, produceKindCode, 0L, Nothing, "").
+          VelratoOrderDocumentFactory.TargetBooks(c, tx, produceKindCode, 0L, Nothing, "").
             Where(Function(t) t.CanCreate).ToList()
         ' With a configured production sheet, only that book is eligible. If it cannot be created,
         ' the request fails even without target_sheet_id.
@@ -171,8 +171,8 @@ Partial Public NotInheritable Class SilaWebRequests
             targetBook = targets(0)
         End If
 
-        Dim result As VelratoOrderCreateResult = SilaOrderDocumentFactory.CreateFromSource(
-          c, tx, New SilaOrderCreateRequest() With {
+        Dim result As VelratoOrderCreateResult = VelratoOrderDocumentFactory.CreateFromSource(
+          c, tx, New VelratoOrderCreateRequest() With {
             .SourceDocType = target.SheetID, .SourceFatoraID = target.DocumentID,
             .Kind = SilaDocumentLinkKind.Produce, .TargetSheetID = targetBook.SheetID,
             .EstelamType = CType(estelamType, Byte?), .LineQuantities = quantities},
@@ -233,7 +233,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' The schema check comes first because IsActiveFor and the link reads depend on the link
         ' tables.
         If Not SilaDocumentLinkService.SchemaReady(c, tx) Then Return Nothing
-        If Not SilaOrderWorkflowSettings.IsActiveFor(c, tx, sheet) Then Return Nothing
+        If Not VelratoOrderWorkflowSettings.IsActiveFor(c, tx, sheet) Then Return Nothing
         Return New SilaDocumentKey(sheet, document)
     End Function
 
@@ -277,10 +277,10 @@ Partial Public NotInheritable Class SilaWebRequests
       tx As SqlClient.SqlTransaction, user As WebUser, body As JObject) As Outcome
         Dim doc As SilaDocumentKey? = WorkflowDocumentOf(c, tx, body)
         If Not doc.HasValue Then Return Nothing
-        If SilaOrderWorkflowSettings.ReadBook(c, tx, doc.Value.DocType).BookType _
+        If VelratoOrderWorkflowSettings.ReadBook(c, tx, doc.Value.DocType).BookType _
           <> 2 Then Return Nothing
         If SilaDocumentLinkService.LinksOfTarget(c, tx, doc.Value.DocType, doc.Value.FatoraID, False).Count = 0 Then Return Nothing
-        Dim reason As String = SilaPurchaseMatchService.CleanReason(
+        Dim reason As String = VelratoPurchaseMatchService.CleanReason(
           Text(body, "variance_reason", 300, "variance_reason"))
         ' The gate acts only while the document is waiting (DocumentWait=1) and not deleted. Any
         ' other approve falls through and is checked after the command instead.
@@ -288,17 +288,17 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim overdeliverInvoice As Func(Of String, Boolean) = Function(key) user.Can(key)
         ' Links are resynced before the evaluation so the variance is measured against current
         ' links. A refused resync aborts the approve.
-        Dim resync As SilaDocumentLinkResult = SilaOrderDocumentFactory.ResyncTargetLinks(c, tx, doc.Value.DocType, doc.Value.FatoraID, user.UserNo, overdeliverInvoice)
+        Dim resync As SilaDocumentLinkResult = VelratoOrderDocumentFactory.ResyncTargetLinks(c, tx, doc.Value.DocType, doc.Value.FatoraID, user.UserNo, overdeliverInvoice)
         If resync.Outcome = SilaDocumentLinkOutcome.Refused Then Throw New SilaWebRejection("WEB_ORDER_LINK_REFUSED", "lines", New InvalidOperationException(resync.Message))
-        Dim evaluation As SilaPurchaseMatchResult = SilaPurchaseMatchService.Evaluate(c, tx, doc.Value.DocType, doc.Value.FatoraID, Nothing)
+        Dim evaluation As VelratoPurchaseMatchResult = VelratoPurchaseMatchService.Evaluate(c, tx, doc.Value.DocType, doc.Value.FatoraID, Nothing)
         Dim canAccept As Boolean = overdeliverInvoice(SilaOrderWorkflowHost.PermissionKey(2, "varianceaccept"))
-        Select Case SilaPurchaseMatchService.Decide(evaluation, reason, canAccept)
+        Select Case VelratoPurchaseMatchService.Decide(evaluation, reason, canAccept)
             Case VelratoPurchaseVarianceDecision.ReasonRequired
                 Throw New SilaWebRejection("WEB_PURCHASE_VARIANCE_REASON_REQUIRED", "variance_reason")
             Case VelratoPurchaseVarianceDecision.Deny
                 ' The held outcome carries NoSideEffects, so OrderWorkflowAfterCommand returns at
                 ' once for it and the awaiting flag set here stays in place.
-                SilaPurchaseMatchService.SetAwaiting(c, tx, doc.Value.DocType, doc.Value.FatoraID, True, user.UserNo, reason & " (سيلا ويب)")
+                VelratoPurchaseMatchService.SetAwaiting(c, tx, doc.Value.DocType, doc.Value.FatoraID, True, user.UserNo, reason & " (سيلا ويب)")
                 Dim documentNo As String = Convert.ToString(VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) ISNULL(CONVERT(nvarchar(50),DocumentNo),N'') FROM dbo.TblFatora WHERE DocumentType=@s AND FatoraID=@d ORDER BY IDNumber", "@s", CObj(doc.Value.DocType), "@d", CObj(doc.Value.FatoraID)), Globalization.CultureInfo.InvariantCulture)
                 Return New Outcome() With {.SheetID = doc.Value.DocType,
                   .DocumentID = doc.Value.FatoraID, .DocumentNo = documentNo,
@@ -307,7 +307,7 @@ Partial Public NotInheritable Class SilaWebRequests
                   .ResultJson = New JObject(
                     New JProperty("awaiting", True),
                     New JProperty("tolerance", evaluation.TolerancePercent.ToString("0.000", Globalization.CultureInfo.InvariantCulture)),
-                    New JProperty("lines", SilaPurchaseMatchService.VarianceLines(evaluation).Count)).ToString(Newtonsoft.Json.Formatting.None)}
+                    New JProperty("lines", VelratoPurchaseMatchService.VarianceLines(evaluation).Count)).ToString(Newtonsoft.Json.Formatting.None)}
             Case Else
                 Return Nothing
         End Select
@@ -326,22 +326,22 @@ Partial Public NotInheritable Class SilaWebRequests
           OrElse kind = "invoice.delete"
         If Not family Then Return
         If Not SilaDocumentLinkService.SchemaReady(c, tx) _
-          OrElse Not SilaOrderWorkflowSettings.IsActiveFor(c, tx, result.SheetID) _
+          OrElse Not VelratoOrderWorkflowSettings.IsActiveFor(c, tx, result.SheetID) _
           OrElse SilaDocumentLinkService.LinksOfTarget(c, tx, result.SheetID, result.DocumentID, False).Count = 0 Then Return
         Dim overdeliverInvoice As Func(Of String, Boolean) = Function(key) user.Can(key)
         ' Only an approve, or an update that posted, is a resolved entry. Only resolved entries
         ' are resynced, evaluated and cleared of awaiting.
         Dim resolvedEntry As Boolean = kind = "invoice.approve" OrElse (kind = "invoice.update" AndAlso result.Posted)
-        Dim sheetIsPurchase As Boolean = SilaOrderWorkflowSettings.ReadBook(c, tx, result.SheetID).BookType = 2
-        Dim evaluation As SilaPurchaseMatchResult = Nothing
+        Dim sheetIsPurchase As Boolean = VelratoOrderWorkflowSettings.ReadBook(c, tx, result.SheetID).BookType = 2
+        Dim evaluation As VelratoPurchaseMatchResult = Nothing
         If resolvedEntry _
           Then
-            Dim resync As SilaDocumentLinkResult = SilaOrderDocumentFactory.ResyncTargetLinks(c, tx, result.SheetID, result.DocumentID, user.UserNo, overdeliverInvoice)
+            Dim resync As SilaDocumentLinkResult = VelratoOrderDocumentFactory.ResyncTargetLinks(c, tx, result.SheetID, result.DocumentID, user.UserNo, overdeliverInvoice)
             If resync.Outcome = SilaDocumentLinkOutcome.Refused Then
                 Throw New SilaWebRejection("WEB_ORDER_LINK_REFUSED", "lines", New InvalidOperationException(resync.Message))
             End If
             If sheetIsPurchase Then
-                evaluation = SilaPurchaseMatchService.Evaluate(c, tx, result.SheetID, result.DocumentID, Nothing)
+                evaluation = VelratoPurchaseMatchService.Evaluate(c, tx, result.SheetID, result.DocumentID, Nothing)
                 ' This throws before AfterTargetStateChanged and RecordAccepted run, so an
                 ' unpermitted variance records nothing.
                 If evaluation.Outcome = VelratoPurchaseMatchOutcome.Evaluated AndAlso evaluation.NeedsAcceptance AndAlso Not overdeliverInvoice(SilaOrderWorkflowHost.PermissionKey(2, "varianceaccept")) Then
@@ -351,15 +351,15 @@ Partial Public NotInheritable Class SilaWebRequests
         End If
         ' This runs for all four kinds, including cancel and delete, whenever the target has
         ' links.
-        SilaOrderDocumentFactory.AfterTargetStateChanged(c, tx, result.SheetID, result.DocumentID, user.UserNo)
+        VelratoOrderDocumentFactory.AfterTargetStateChanged(c, tx, result.SheetID, result.DocumentID, user.UserNo)
         If evaluation IsNot Nothing AndAlso evaluation.Outcome = VelratoPurchaseMatchOutcome.Evaluated _
             AndAlso evaluation.Variances.Count > 0 Then
             ' A web approve records the reason the operator typed, tagged
             ' " (سيلا ويب)".
-            Dim reason As String = If(body Is Nothing OrElse kind <> "invoice.approve", String.Empty, SilaPurchaseMatchService.CleanReason(Text(body, "variance_reason", 300, "variance_reason")))
+            Dim reason As String = If(body Is Nothing OrElse kind <> "invoice.approve", String.Empty, VelratoPurchaseMatchService.CleanReason(Text(body, "variance_reason", 300, "variance_reason")))
             If kind = "invoice.approve" AndAlso evaluation.NeedsAcceptance AndAlso reason = String.Empty _
                 Then Throw New SilaWebRejection("WEB_PURCHASE_VARIANCE_REASON_REQUIRED", "variance_reason")
-            Dim accepted As SilaPurchaseMatchResult = SilaPurchaseMatchService.RecordAccepted(c, tx, result.SheetID, result.DocumentID, evaluation.Variances, user.UserNo, overdeliverInvoice, If(reason = String.Empty, Nothing, reason & " (سيلا ويب)"))
+            Dim accepted As VelratoPurchaseMatchResult = VelratoPurchaseMatchService.RecordAccepted(c, tx, result.SheetID, result.DocumentID, evaluation.Variances, user.UserNo, overdeliverInvoice, If(reason = String.Empty, Nothing, reason & " (سيلا ويب)"))
             If accepted.Outcome = VelratoPurchaseMatchOutcome.PermissionDenied Then
                 Throw New SilaWebRejection("WEB_PURCHASE_VARIANCE", "lines")
             End If
@@ -367,7 +367,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' Awaiting is cleared only after variances are recorded, and only on purchase books.
         If resolvedEntry Then
             If sheetIsPurchase _
-                Then SilaPurchaseMatchService.SetAwaiting(c, tx, result.SheetID, result.DocumentID, False, user.UserNo, Nothing)
+                Then VelratoPurchaseMatchService.SetAwaiting(c, tx, result.SheetID, result.DocumentID, False, user.UserNo, Nothing)
         End If
     End Sub
 #End Region

@@ -287,7 +287,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Throw New SilaWebRejection("WEB_REQUEST_CONFLICT", "")
         ' The recipient is recomputed from the account's current phone fields, so a phone change
         ' since preparing is a conflict.
-        If SilaWhatsAppE164.Normalize(
+        If VelratoWhatsAppE164.Normalize(
             SilaWhatsAppCenterPresenter.NormalizePhone(Convert.ToString(row("ContCode")), Convert.ToString(row("MobileNo")))) <>
            CStr(row("Recipient")) Then _
             Throw New SilaWebRejection("WEB_REQUEST_CONFLICT", "")

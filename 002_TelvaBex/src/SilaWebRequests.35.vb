@@ -43,7 +43,7 @@ Partial Public NotInheritable Class SilaWebRequests
   .MessageKind = SilaWhatsAppCenterPresenter.MessageKindForAttachment(attachment),
   .SourceKind = "SilaWeb.Financial",
   .SourceId = "account:" & accountID.ToString(CultureInfo.InvariantCulture),
-  .CreatingDeviceFingerprint = SilaWhatsAppRuntimeComposition.CurrentDeviceFingerprint(),
+  .CreatingDeviceFingerprint = VelratoWhatsAppRuntimeComposition.CurrentDeviceFingerprint(),
   .UserId = actor,
   .Attachment = attachment})
     End Sub

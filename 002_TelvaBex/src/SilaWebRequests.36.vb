@@ -56,7 +56,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' not affect the sealed text.
         entry.LocalDate = Convert.ToDateTime(row("LocalDate"), CultureInfo.InvariantCulture).ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
         entry.Payload = Convert.ToString(row("Payload"), CultureInfo.InvariantCulture)
-        entry.PayloadHash = SilaOfflineCrypto.ToHex(ph)
+        entry.PayloadHash = VelratoOfflineCrypto.ToHex(ph)
         entry.PrevSeal = Convert.ToString(row("PrevSeal"), CultureInfo.InvariantCulture)
         entry.Seal = Convert.ToString(row("Seal"), CultureInfo.InvariantCulture)
         entry.Signature = Convert.ToString(row("Signature"), CultureInfo.InvariantCulture)
@@ -71,7 +71,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Throw rejected()
         Catch ex As FormatException
             Throw rejected()
-        Catch ex As SilaOfflineCryptoException
+        Catch ex As VelratoOfflineCryptoException
             Throw rejected()
         End Try
         If verdict Is Nothing OrElse Not verdict.Ok Then Throw rejected()

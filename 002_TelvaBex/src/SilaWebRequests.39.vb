@@ -119,7 +119,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If review Is Nothing OrElse draft Is Nothing Then Return
         For Each line As VelratoInvoiceEntryLineDraft In draft.Items
             If line.Serials Is Nothing OrElse line.Serials.Count = 0 Then Continue For
-            For Each bad As SilaOfflineSerials.Conflict In SilaOfflineSerials.CheckLine(c, tx, kind, line.ItemId, line.Serials)
+            For Each bad As VelratoOfflineSerials.Conflict In VelratoOfflineSerials.CheckLine(c, tx, kind, line.ItemId, line.Serials)
                 ' The detail is "item name — serial". A null item name becomes empty.
                 review.Reasons.Add(New SilaWebRejection(bad.Code, (If(line.ItemName, "")).Trim() & " — " & bad.Serial))
             Next
@@ -140,7 +140,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 End If
             End If
         End If
-        If Present(line, "serials") AndAlso SilaOfflineSerials.ScreenKind(kind) Then
+        If Present(line, "serials") AndAlso VelratoOfflineSerials.ScreenKind(kind) Then
             If Not state.SerialLicensed.HasValue Then state.SerialLicensed = SerialNumbersLicensed()
             If state.SerialLicensed.Value Then
                 serials = SerialsOf(line, path, state.DocumentSerials)

@@ -111,7 +111,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim localDebit As Decimal = 0D
         Dim localCredit As Decimal = 0D
         For Each entryLine As SilaJournalEntryLineDraft In draft.Lines
-            Dim lineLocal As Decimal = SilaJournalEntryService.WebJournalLineLocal(entryLine, draft.CurrSarf)
+            Dim lineLocal As Decimal = VelratoJournalEntryService.WebJournalLineLocal(entryLine, draft.CurrSarf)
             If String.Equals(entryLine.Side, "debit", StringComparison.OrdinalIgnoreCase) Then
                 localDebit += lineLocal
             Else

@@ -209,7 +209,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' row is written together with the item fields or not at all.
             Dim afterMaster As Action(Of SqlConnection, SqlTransaction, Long) =
                 Sub(cx, txx, rowId) ApplyItemUnitDefaults(cx, txx, rowId, itemName, unitDefaultsChanged)
-            Dim baseRequest As New SilaItemUpdateRequest() With {
+            Dim baseRequest As New VelratoItemUpdateRequest() With {
                 .ItemID = itemId,
                 .ItemFilterGroupID = If(Not IsDBNull(iRow("ItemFilterGroupID")), CType(Convert.ToInt64(iRow("ItemFilterGroupID"), Globalization.CultureInfo.InvariantCulture), Long?), CType(Nothing, Long?)),
                 .ItemFilterClassificationID = If(Not IsDBNull(iRow("ItemFilterClassificationID")), CType(Convert.ToInt64(iRow("ItemFilterClassificationID"), Globalization.CultureInfo.InvariantCulture), Long?), CType(Nothing, Long?)),
@@ -219,7 +219,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 .BeforeCommit = afterMaster
             }
             ' A failed save rejects the whole request.
-            If Not SilaItemCreationService.UpdateItemWithinTransaction(baseRequest, c, tx).Succeeded Then Throw New SilaWebRejection("WEB_ITEM_SAVE_FAILED", "")
+            If Not VelratoItemCreationService.UpdateItemWithinTransaction(baseRequest, c, tx).Succeeded Then Throw New SilaWebRejection("WEB_ITEM_SAVE_FAILED", "")
             ' Logged only when item fields or the default unit name were actually applied.
             CardHistory(c, tx, run, user.UserNo, "تعديل صنف",
                 "تعديل بيانات الصنف [ " & itemId.ToString(Globalization.CultureInfo.InvariantCulture) & " - " & run.Name & " ]")

@@ -29,8 +29,8 @@ Partial Public NotInheritable Class SilaWebRequests
                          Sub() Throw New SilaWebRejection("WEB_MARBLE_REJECTED", "marble_delete"), "WEB_MARBLE_REJECTED")
         Else
             ' an approved document is suspended first, then deleted through the lifecycle
-            If Not t.Waiting Then SilaInvoiceDocumentLifecycleService.SuspendWithin(c, tx, t.DocumentID, t.SheetID, user.UserNo)
-            SilaInvoiceDocumentLifecycleService.Delete(c, tx, t.DocumentID, t.SheetID, user.UserNo)
+            If Not t.Waiting Then VelratoInvoiceDocumentLifecycleService.SuspendWithin(c, tx, t.DocumentID, t.SheetID, user.UserNo)
+            VelratoInvoiceDocumentLifecycleService.Delete(c, tx, t.DocumentID, t.SheetID, user.UserNo)
         End If
         ' Every path that reaches here marks the document's car weighings and barcodes as deleted.
         SilaInvoiceEntryService.ApplyWebCarStateForDocument(c, tx, CInt(user.UserNo), t.SheetID, t.DocumentID,
@@ -76,7 +76,7 @@ Partial Public NotInheritable Class SilaWebRequests
                     SilaInvoiceEntryService.UnpostWebLegacyDocument(c, tx, t.SheetID, t.DocumentID, CInt(user.UserNo))
                 End If
             Else
-                SilaInvoiceDocumentLifecycleService.SuspendWithin(c, tx, t.DocumentID, t.SheetID, user.UserNo)
+                VelratoInvoiceDocumentLifecycleService.SuspendWithin(c, tx, t.DocumentID, t.SheetID, user.UserNo)
             End If
         End If
 
@@ -195,7 +195,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' A failure while capturing diagnostics is swallowed, so the apply-failed code is still
         ' returned.
         Try
-            SilaFailureDiagnostics.Capture(ex, stage)
+            VelratoFailureDiagnostics.Capture(ex, stage)
         Catch captureFailure As Exception
         End Try
         Return BranchDocApplyFailedCode

@@ -359,7 +359,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim held As List(Of SilaWebRejection) = BranchDocBlocking(rejections, force, row)
         If held.Count > 0 Then Return held
 
-        SilaJournalEntryService.ReplaceWebJournal(c, tx, CInt(t.QaidID), t.DocumentID, draft, CInt(user.UserNo))
+        VelratoJournalEntryService.ReplaceWebJournal(c, tx, CInt(t.QaidID), t.DocumentID, draft, CInt(user.UserNo))
         TagJournal(c, tx, t.QaidID, requestedDims.BranchID, journalDims,
             headerDims.BranchID > 0L OrElse preservedPairs.Any(Function(k) k <> PairKey(0L, 0L)))
         BranchDocHistory(c, tx, user, t.SheetID, t.DocumentID, t.DocumentNo, sheetName, "تعديل قيد", "تعديل القيد المالي")

@@ -11,7 +11,7 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Sub BranchDocDeleteVoucher(ByVal c As SqlConnection, ByVal tx As SqlTransaction, ByVal user As WebUser, ByVal t As DocTarget)
         Dim result As SilaFinancialTxnResult
         Using BeginShiftUserScope(c, tx, user.ConnectionString, user)
-            result = SilaFinancialTxnService.DeleteWithin(c, tx, t.SheetID, t.DocumentID, user.UserNo, FinancialTxnRightsOf(user))
+            result = VelratoFinancialTxnService.DeleteWithin(c, tx, t.SheetID, t.DocumentID, user.UserNo, FinancialTxnRightsOf(user))
         End Using
         If result Is Nothing OrElse Not result.Succeeded Then Throw BranchDocVoucherFail(result)
         BranchDocHistory(c, tx, user, t.SheetID, t.DocumentID, t.DocumentNo, Convert.ToString(t.SheetRow("SheetName"), CultureInfo.InvariantCulture), "حذف سند مالي", "حذف سند مالي")
@@ -35,7 +35,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If Not t.Waiting Then
             Dim undone As SilaFinancialTxnResult
             Using BeginShiftUserScope(c, tx, user.ConnectionString, user)
-                undone = SilaFinancialTxnService.UnapproveWithin(c, tx, t.SheetID, t.DocumentID, user.UserNo, rights)
+                undone = VelratoFinancialTxnService.UnapproveWithin(c, tx, t.SheetID, t.DocumentID, user.UserNo, rights)
             End Using
             If undone Is Nothing OrElse Not undone.Succeeded Then Throw BranchDocVoucherFail(undone)
             BranchDocHistory(c, tx, user, t.SheetID, t.DocumentID, t.DocumentNo, sheetName, "إلغاء اعتماد سند مالي", "إلغاء اعتماد سند مالي")
@@ -58,7 +58,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If blockedJournal.Count > 0 Then Return blockedJournal
         Dim edited As SilaFinancialTxnResult
         Using BeginShiftUserScope(c, tx, user.ConnectionString, user)
-            edited = SilaFinancialTxnService.ReplaceWithin(c, tx, user.ConnectionString, draft, user.UserNo, post, user.Dims.CurrentBranchID, rights)
+            edited = VelratoFinancialTxnService.ReplaceWithin(c, tx, user.ConnectionString, draft, user.UserNo, post, user.Dims.CurrentBranchID, rights)
         End Using
         If edited Is Nothing OrElse Not edited.Succeeded Then Throw BranchDocVoucherFail(edited)
         BranchDocHistory(c, tx, user, t.SheetID, t.DocumentID, t.DocumentNo, sheetName, If(post, "تعديل واعتماد سند مالي", "تعديل سند مالي معلّق"), "تعديل سند مالي")

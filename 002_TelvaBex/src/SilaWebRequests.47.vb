@@ -129,7 +129,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim numberTable = Convert.ToString(sheetRow("TblNoName"), CultureInfo.InvariantCulture).Trim
         ' The number table name comes from the sheet row and must pass IsSafeNumberTable before
         ' the save receives it.
-        If Not SilaReceiptFastSave.IsSafeNumberTable(numberTable) Then _
+        If Not VelratoReceiptFastSave.IsSafeNumberTable(numberTable) Then _
             Throw New SilaWebRejection("WEB_NUMBER_TABLE_INVALID", "sheet_id")
 
         Dim reasons As New List(Of SilaWebRejection)
@@ -209,7 +209,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If waiting AndAlso invoices IsNot Nothing Then invoices.DeferLinks()
 
         Dim esalRow As DataRow = Nothing, qaidNoRow As DataRow = Nothing
-        SilaReceiptFastSave.NewRowsWithin(connectionString, c, tx, esalRow, qaidNoRow)
+        VelratoReceiptFastSave.NewRowsWithin(connectionString, c, tx, esalRow, qaidNoRow)
         ' This is server local time. SaveTime keeps whole seconds only, e.g. 14:05:09.870 is
         ' stored as 14:05:09.
         Dim serverNow = DateTime.Now, serverTime = New TimeSpan(serverNow.Hour, serverNow.Minute, serverNow.Second)
@@ -298,7 +298,7 @@ Partial Public NotInheritable Class SilaWebRequests
             .BranchSessionActive = user.Dims.CurrentBranchID > 0,
             .BaseCurrencyID = baseCurrencyId, .BalanceGridTreeID = cashBoxId,
             .JournalLines = journalLines}
-        Dim created = SilaReceiptFastSave.CommitWithin(fastSave, c, tx)
+        Dim created = VelratoReceiptFastSave.CommitWithin(fastSave, c, tx)
         ' Invoice links are written now only for a posted document; for a waiting one they were
         ' deferred above.
         If invoices IsNot Nothing AndAlso Not waiting Then _

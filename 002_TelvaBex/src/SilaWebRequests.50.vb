@@ -115,7 +115,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim reasons As New List(Of SilaWebRejection)
         For Each line In outputs.Concat(raws)
             If line.Serials Is Nothing Then Continue For
-            For Each issue In SilaOfflineSerials.CheckLine(c, tx, If(outputs.Contains(line), 16, 15), line.ItemId, line.Serials)
+            For Each issue In VelratoOfflineSerials.CheckLine(c, tx, If(outputs.Contains(line), 16, 15), line.ItemId, line.Serials)
                 ' Serial issues are collected as reasons instead of thrown, so the document is
                 ' still created and the issues are reported with it.
                 reasons.Add(New SilaWebRejection(issue.Code, line.ItemName.Trim() & " — " & issue.Serial))

@@ -33,7 +33,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' CreateDraft's saved outputs are sorted by OutputLineID and paired with the request's
         ' outputs by position. The mapping is right only if line IDs follow the input list order.
         ' A count mismatch aborts the draft so no output is linked to the wrong line.
-        Dim savedOutputs = SilaManufacturingWebPosting.CreateDraft(c, tx, fatoraId, sheetId, batchOutputs, CType(mode, SilaInvoiceExpenseAllocationMode), rawStore, False).Outputs.OrderBy(Function(o) o.OutputLineID).ToList()
+        Dim savedOutputs = VelratoManufacturingWebPosting.CreateDraft(c, tx, fatoraId, sheetId, batchOutputs, CType(mode, SilaInvoiceExpenseAllocationMode), rawStore, False).Outputs.OrderBy(Function(o) o.OutputLineID).ToList()
         If savedOutputs.Count <> outputs.Count Then Throw New InvalidOperationException("WEB_MANUFACTURING_OUTPUTS")
         ' From here on IdNumber holds the saved OutputLineID, which the raw rows, contributions,
         ' demand links and serials refer to.
@@ -53,7 +53,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' CurrSar divide by rate, so a zero rate throws DivideByZeroException. An empty
             ' OutputRef leaves the raw unlinked (0); any other value must match an output or First
             ' throws.
-            SilaManufacturingWebPosting.InsertRaw(c, tx, fatoraId, sheetId, New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
+            VelratoManufacturingWebPosting.InsertRaw(c, tx, fatoraId, sheetId, New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
                 {"ItemID", raw.ItemId}, {"ItemName", raw.ItemName}, {"UnitID", raw.UnitId},
                 {"UnitKmia", raw.Factor}, {"FatoraKmia", raw.Quantity}, {"Kmia", baseQuantity}, {"KmiaPay", baseQuantity},
                 {"StoreID", raw.StoreId}, {"TreeCostID", costCenter}, {"CurrID", currencyId}, {"CurrSarf", rate},
@@ -61,7 +61,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 {"Sum", Decimal.Round((raw.Cost * baseQuantity) / rate, 3, MidpointRounding.AwayFromZero)}, {"ItemCost", raw.Cost}, {"CostBeforeExpenses", raw.Cost}, {"InventoryCostTotal", Decimal.Round(raw.Cost * baseQuantity, 3, MidpointRounding.AwayFromZero)},
                 {"MaxUnitKmia", Decimal.Round(baseQuantity / units, 3, MidpointRounding.AwayFromZero)}, {"SlahiaDate", If(raw.Expiry.HasValue, CType(raw.Expiry.Value.Date, Object), DBNull.Value)}, {"Note", raw.Note}},
                 If(raw.OutputRef = "", 0L, outputs.First(Function(o) o.OutputRef = raw.OutputRef).IdNumber),
-                SilaManufacturingWebPosting.DocumentSnapshot(c, tx, fatoraId, sheetId))
+                VelratoManufacturingWebPosting.DocumentSnapshot(c, tx, fatoraId, sheetId))
             ' Reads the new raw row back as the highest non-output IDNumber on the document. This
             ' relies on the row just inserted in this transaction having the largest ID.
             raw.IdNumber = Convert.ToInt64(VelratoStoreRepository.Scalar(c, tx, "SELECT ISNULL(MAX(IDNumber),0) FROM dbo.TblFatoraHaraka WHERE FatoraID=@f AND DocumentType=@s AND ISNULL(IsEntajRow,0)<>1", "@f", fatoraId, "@s", sheetId), CultureInfo.InvariantCulture)
@@ -70,7 +70,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If parts.Count > 0 Then
             ' Existing contributions are loaded and the manual ones appended, because
             ' SaveContributions is given the whole list for the document.
-            Dim contributions = SilaManufacturingWebPosting.Load(c, tx, fatoraId, sheetId).Contributions.ToList()
+            Dim contributions = VelratoManufacturingWebPosting.Load(c, tx, fatoraId, sheetId).Contributions.ToList()
             For Each part In parts
                 ' Each part names a raw (Item1), an output (Item2) and a base quantity (Item3). An
                 ' unmatched reference makes First throw and abort the transaction.
@@ -87,8 +87,8 @@ Partial Public NotInheritable Class SilaWebRequests
                     .ActualBaseQuantity = part.Item3,
                     .IsManual = True})
             Next
-            SilaManufacturingWebPosting.SaveContributions(c, tx, fatoraId, sheetId, contributions,
-                                                          SilaManufacturingWebPosting.DocumentSnapshot(c, tx, fatoraId, sheetId))
+            VelratoManufacturingWebPosting.SaveContributions(c, tx, fatoraId, sheetId, contributions,
+                                                          VelratoManufacturingWebPosting.DocumentSnapshot(c, tx, fatoraId, sheetId))
         End If
     End Sub
 

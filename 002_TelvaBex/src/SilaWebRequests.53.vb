@@ -79,7 +79,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim values As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         If holder Is Nothing Then Return values
         For Each p As JProperty In holder.Properties()
-            Dim field = SilaWorkOrderCardService.FieldOf(p.Name)
+            Dim field = VelratoWorkOrderCardService.FieldOf(p.Name)
             ' Unknown names and non-string values reject the whole envelope, with the field's
             ' path.
             If field Is Nothing OrElse p.Value.Type <> JTokenType.String Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", path & p.Name)
@@ -103,7 +103,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' stored.
             If fieldText.Length > ImportMaxCellChars Then Throw New SilaWebRejection("WEB_TEXT_INVALID", path & p.Name)
             Try
-                SilaWorkOrderCardService.FieldValue(field.Type, fieldText)
+                VelratoWorkOrderCardService.FieldValue(field.Type, fieldText)
             Catch ex As FormatException
                 Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", path & p.Name)
             Catch ex As OverflowException
@@ -151,7 +151,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' A missing or null note becomes an empty string.
             Dim noteText As String = If(note Is Nothing OrElse note.Type = JTokenType.Null, "", CStr(note))
             If noteText.Length > ImportMaxCellChars Then Throw New SilaWebRejection("WEB_TEXT_INVALID", rowPath & "note")
-            lines.Add(SilaWorkOrderCardService.LineText(accountID.ToString(CultureInfo.InvariantCulture), amount, noteText))
+            lines.Add(VelratoWorkOrderCardService.LineText(accountID.ToString(CultureInfo.InvariantCulture), amount, noteText))
             If typed IsNot Nothing Then typed.Add(Tuple.Create(accountID, amount, noteText))
         Next
         Return lines
@@ -192,9 +192,9 @@ Partial Public NotInheritable Class SilaWebRequests
             End If
             Dim fieldValues As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
             For Each pair As KeyValuePair(Of String, String) In values
-                fieldValues(pair.Key) = SilaWorkOrderCardService.FieldValue(SilaWorkOrderCardService.FieldOf(pair.Key).Type, pair.Value)
+                fieldValues(pair.Key) = VelratoWorkOrderCardService.FieldValue(VelratoWorkOrderCardService.FieldOf(pair.Key).Type, pair.Value)
             Next
-            saved = SilaWorkOrderCardService.SaveWithin(c, tx, fieldValues, typed, If(documentNo, ""), orderSheetID, orderID, user.UserNo)
+            saved = VelratoWorkOrderCardService.SaveWithin(c, tx, fieldValues, typed, If(documentNo, ""), orderSheetID, orderID, user.UserNo)
             ' A taken document number does not stop the save. It becomes a reason, which leaves
             ' the result unposted.
             If saved.NumberUsed Then reasons.Add(New SilaWebRejection(DesktopNumberUsedCode, "offline.document_no"))
@@ -216,7 +216,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Dim oldLines = DesktopWorkOrderLines(c, tx, device, body("old_lines"), "old_lines", Nothing)
             ' The old values and lines are what the device last saw. Any field changed since then
             ' comes back as a conflict and is reported as a reason, not an exception.
-            saved = SilaWorkOrderCardService.UpdateWithin(c, tx, workOrderID, values, oldValues, lines, oldLines, typed, user.UserNo)
+            saved = VelratoWorkOrderCardService.UpdateWithin(c, tx, workOrderID, values, oldValues, lines, oldLines, typed, user.UserNo)
             If saved.Conflicts.Count > 0 Then reasons.Add(New SilaWebRejection(DesktopWorkOrderChangedCode, String.Join("، ", saved.Conflicts)))
         End If
         TakeDesktopLaneReasons(reasons)
@@ -238,8 +238,8 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim current = Convert.ToString(VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) ISNULL(CONVERT(nvarchar(60),DocumentNo),N'') FROM dbo.TblGarmetraAmal WITH(UPDLOCK) WHERE GarmetraAmalID=@w AND DocumentType=7777 AND ISNULL(Del,0)<>1 ORDER BY IDNumber DESC", New Object() {"@w", documentId}), CultureInfo.InvariantCulture)
         If current Is Nothing Then Throw New SilaWebRejection("WEB_DOCUMENT_NOT_FOUND", "document_id")
         Dim number = current.Trim()
-        If SilaWorkOrderCardService.NumberUsed(c, tx, number, documentId) Then
-            number = SilaWorkOrderCardService.NextNumber(c, tx, documentId)
+        If VelratoWorkOrderCardService.NumberUsed(c, tx, number, documentId) Then
+            number = VelratoWorkOrderCardService.NextNumber(c, tx, documentId)
             VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblGarmetraAmal SET DocumentNo=@n WHERE GarmetraAmalID=@w AND DocumentType=7777", New Object() {"@n", number, "@w", documentId})
         End If
         Return New Outcome With {.SheetID = 7777, .DocumentID = documentId, .DocumentNo = number, .Posted = True, .State = "done"}

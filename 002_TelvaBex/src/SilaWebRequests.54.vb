@@ -63,7 +63,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Next
 
         ' الخدمة تغلف القيد والمخزون ومكافئ الترقيم وقيد مراجعة الخزنة معاً
-        Dim priced = SilaOrderPricingService.PriceOrder(c, tx, sheet, order_id, source_prices, user.UserNo, Function(ns) True)
+        Dim priced = VelratoOrderPricingService.PriceOrder(c, tx, sheet, order_id, source_prices, user.UserNo, Function(ns) True)
         ' A permission refusal from the pricing service is reported against the request kind.
         If priced.NeedsPermission Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "kind", New InvalidOperationException(If(priced.Message, "")))
         If Not priced.Done Then Throw New SilaWebRejection("WEB_ORDER_PRICE_REFUSED", "lines", New InvalidOperationException(If(priced.Message, "")))

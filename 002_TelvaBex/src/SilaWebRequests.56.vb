@@ -532,8 +532,8 @@ Partial Public NotInheritable Class SilaWebRequests
         End Try
         If raw.Length = 0 Then Return Nothing
 
-        Dim markup As SilaMarbleSketchMarkup = Nothing
-        If Not SilaMarbleSketchMarkup.TryParse(raw, markup) OrElse markup Is Nothing Then Return Nothing
+        Dim markup As VelratoMarbleSketchMarkup = Nothing
+        If Not VelratoMarbleSketchMarkup.TryParse(raw, markup) OrElse markup Is Nothing Then Return Nothing
         Return markup.Serialize()
     End Function
 

@@ -230,7 +230,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
         Private Shared Sub ApplyItemSlabs(c As SqlConnection, tx As SqlTransaction, user As WebUser, rows As List(Of JObject), run As CardRun, itemId As Long, itemLabel As String, created As Boolean)
             If rows Is Nothing OrElse rows.Count = 0 Then Return
-            Dim subPackReady = SilaSlabSubPacks.IsReady(c, tx)
+            Dim subPackReady = VelratoSlabSubPacks.IsReady(c, tx)
             ' When the sub-pack column is absent, a typed NULL column stands in for it, so every
             ' row has the same shape.
             Dim sourceSql = "SELECT TOP(1) b.BarcodeID,b.Altol,b.Alard,b.Alertefa,b.Alhozma," & If(subPackReady, "b.SubPackCode", "CONVERT(nvarchar(400),NULL) SubPackCode") & ",ISNULL(b.BarcodeSale,0) Sold,CASE WHEN EXISTS(SELECT 1 FROM dbo.TblFatoraHaraka h WHERE h.CysarexBarcodeID=b.BarcodeID) THEN 1 ELSE 0 END Used FROM dbo.TblBarcode b WITH(UPDLOCK,HOLDLOCK) WHERE b.ItemID=@i AND b.ItemBarcode=@b ORDER BY b.BarcodeID"

@@ -64,7 +64,7 @@ Partial Public NotInheritable Class SilaWebRequests
                     Try
                         ' An empty Arabic form name means only the scope check applies. Any
                         ' exception counts as unavailable.
-                        available(i) = SilaModuleAccessService.ScopeAvailable(forms(i)) AndAlso (arabic(i).Length = 0 OrElse GlobalVariables.FormAccess(arabic(i), False))
+                        available(i) = VelratoModuleAccessService.ScopeAvailable(forms(i)) AndAlso (arabic(i).Length = 0 OrElse GlobalVariables.FormAccess(arabic(i), False))
                     Catch
                         available(i) = False
                     End Try

@@ -163,7 +163,7 @@ End Sub
 Private Shared Function RoomsLicensed() As Boolean
     ' The hotel fields belong to the licensed Rooms scope.
     Try
-        Return SilaModuleAccessService.ScopeAvailable("Rooms")
+        Return VelratoModuleAccessService.ScopeAvailable("Rooms")
     Catch
         Return False
     End Try

@@ -238,11 +238,11 @@ Partial Public NotInheritable Class SilaWebRequests
             If added.Count > 0 Then SilaReceiptEntryService.WriteReceiptInvoiceLinks(c, tx, t.DocumentID, t.SheetID, 0L, 0L, 0L, added)
         End If
         If post Then BranchDocReceiptState(c, tx, user, t, True)
-        SilaInvoiceSettlementStatus.RefreshForReceipt(c, tx, t.DocumentID, t.SheetID, True)
+        VelratoInvoiceSettlementStatus.RefreshForReceipt(c, tx, t.DocumentID, t.SheetID, True)
         ' Invoices whose link was removed no longer show up through the receipt, so each one is
         ' refreshed on its own.
         For Each item As KeyValuePair(Of Long, Long) In removed
-            SilaInvoiceSettlementStatus.Refresh(c, tx, item.Value, item.Key, True)
+            VelratoInvoiceSettlementStatus.Refresh(c, tx, item.Value, item.Key, True)
         Next
         ' The caller builds its outcome from target.QaidID, so it must carry the journal id
         ' returned by the replace.

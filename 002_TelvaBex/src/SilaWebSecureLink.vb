@@ -201,13 +201,13 @@ Friend NotInheritable Class SilaWebSecureLink
             ' and the link starts unverified with tls pending.
             SaveState(New LinkState() With {.Slug = name, .Host = host, .PrivateIp = privateIp, .IssuedUtc = DateTime.UtcNow, .NotAfterUtc = notAfter, .Database = databaseName, .Verified = False, .ConfiguredHost = If(alreadyBound, host, ""), .PendingReason = PendingTls})
             If alreadyBound Then Reload()
-            SilaWebEvents.Add("سُجّل اسم الرابط الآمن «" & host & "» وصدرت شهادته.")
+            VelratoWebEvents.Add("سُجّل اسم الرابط الآمن «" & host & "» وصدرت شهادته.")
             Return New SilaWebProvisionResult(True, "سُجّل اسم الرابط الآمن وصدرت شهادته: " & host)
         Catch ex As SilaCloudRequestException
             ' A taken name is never retried automatically; the user must choose another.
             If SilaWebSlug.IsTakenCode(ex.ServerCode) Then
                 Dim taken = "الاسم «" & requested & "» مستخدم لشركة أخرى؛ اكتب اسمًا آخر في «خيارات متقدمة» ← «اسم الرابط» ثم اضغط «تغيير الاسم»."
-                SilaWebEvents.Add(taken)
+                VelratoWebEvents.Add(taken)
                 Return New SilaWebProvisionResult(False, taken, ex.ServerCode)
             End If
             Dim text = Describe(ex.ServerCode, ex.StatusCode, ex.Message, automatic:=True)
@@ -249,7 +249,7 @@ Friend NotInheritable Class SilaWebSecureLink
             Catch ex As UnauthorizedAccessException
             End Try
         End If
-        SilaWebEvents.Add(message)
+        VelratoWebEvents.Add(message)
         ' NETWORK is an internal marker for connection failures and is not passed on as a
         ' server code.
         Return New SilaWebProvisionResult(False, message, If(code = "NETWORK", "", code))
@@ -306,7 +306,7 @@ Friend NotInheritable Class SilaWebSecureLink
         Try
             ' The elevated runner is started only when there is something to wire, so no
             ' elevation prompt appears for nothing.
-            If tlsHost <> "" OrElse tunnel IsNot Nothing Then wired = SilaWebElevatedRunner.Run(New VelratoWebElevatedPlan() With {.TlsHost = tlsHost, .TunnelHost = If(tunnel IsNot Nothing, tunnel.Host, ""), .TunnelTokenFile = If(tunnel IsNot Nothing, tunnel.TokenFile, "")}, Nothing, connectionString, "")
+            If tlsHost <> "" OrElse tunnel IsNot Nothing Then wired = VelratoWebElevatedRunner.Run(New VelratoWebElevatedPlan() With {.TlsHost = tlsHost, .TunnelHost = If(tunnel IsNot Nothing, tunnel.Host, ""), .TunnelTokenFile = If(tunnel IsNot Nothing, tunnel.TokenFile, "")}, Nothing, connectionString, "")
         Finally
             ' The token file is removed whether the elevated run succeeded, failed or threw.
             If tunnel IsNot Nothing Then DiscardTunnelTokenFile(tunnel.TokenFile)
@@ -382,7 +382,7 @@ Friend NotInheritable Class SilaWebSecureLink
                 state.PendingError = ""
                 state.NextAttemptUtc = Nothing
                 SaveState(state)
-                SilaWebEvents.Add("الرابط الآمن يعمل: " & link)
+                VelratoWebEvents.Add("الرابط الآمن يعمل: " & link)
                 Return New SilaWebProvisionResult(True, "فُعّل الرابط الآمن: " & link & " — افتح الرابط على الهاتف أو امسح الرمز.")
             End If
             ' If DNS never returned the private address, the health check was skipped. The
@@ -394,7 +394,7 @@ Friend NotInheritable Class SilaWebSecureLink
             state.PendingError = reason
             state.NextAttemptUtc = DateTime.UtcNow.AddHours(1)
             SaveState(state)
-            SilaWebEvents.Add(reason)
+            VelratoWebEvents.Add(reason)
             ' Returns Ok=True even when the link did not answer. The failure is carried in
             ' Code (WEB_TLS_NOT_READY or WEB_DNS_REBIND), so callers must test Code = "" to
             ' know the link works.
@@ -506,12 +506,12 @@ Friend NotInheritable Class SilaWebSecureLink
         End Try
         If issue <> "" Then
             UpkeepState = issue
-            SilaWebEvents.Add(issue)
+            VelratoWebEvents.Add(issue)
             'في وضع التشغيل من دون واجهة نسجّل أيضًا في سجل الشركة
             Try
                 If SilaHeadlessCompanyHost.IsHeadless Then
                     Dim dbName = New Data.SqlClient.SqlConnectionStringBuilder(companyConnectionString).InitialCatalog
-                    If dbName <> "" Then SilaServicePaths.WriteLog("company-" & SilaServicePaths.CompanyKey(dbName), "SILA_WEB_LINK_UPKEEP " & issue)
+                    If dbName <> "" Then VelratoServicePaths.WriteLog("company-" & VelratoServicePaths.CompanyKey(dbName), "SILA_WEB_LINK_UPKEEP " & issue)
                 End If
             Catch
             End Try
@@ -597,7 +597,7 @@ Friend NotInheritable Class SilaWebSecureLink
         Catch ex As UnauthorizedAccessException
 
         End Try
-        SilaWebEvents.Add("تعذر تجديد شهادة الرابط الآمن: " & message)
+        VelratoWebEvents.Add("تعذر تجديد شهادة الرابط الآمن: " & message)
         Return New SilaWebProvisionResult(False, message)
     End Function
 
@@ -1029,7 +1029,7 @@ Friend NotInheritable Class SilaWebSecureLink
             While root.InnerException IsNot Nothing
                 root = root.InnerException
             End While
-            SilaWebEvents.Add("تفصيل الاتصال بخادم سيلا: " & root.GetType().Name & " — " & root.Message)
+            VelratoWebEvents.Add("تفصيل الاتصال بخادم سيلا: " & root.GetType().Name & " — " & root.Message)
             ' The TLS cause is guessed from the exception type or from SSL/TLS in the message
             ' text.
             Dim cause = If(TypeOf root Is Security.Authentication.AuthenticationException OrElse root.Message.IndexOf("SSL", StringComparison.OrdinalIgnoreCase) >= 0 OrElse root.Message.IndexOf("TLS", StringComparison.OrdinalIgnoreCase) >= 0, "رفض ويندوز شهادة خادم سيلا على هذا الجهاز", If(TypeOf ex Is OperationCanceledException, "انتهت مهلة انتظار رد خادم سيلا", "تعذر الوصول إلى خادم سيلا من هذا الجهاز"))
@@ -1351,7 +1351,7 @@ Friend NotInheritable Class SilaWebSecureLink
         Catch ex As Exception When IsExpected(ex)
             Return ""
         End Try
-        If notice <> "" Then SilaWebEvents.Add(notice)
+        If notice <> "" Then VelratoWebEvents.Add(notice)
         Return notice
     End Function
 
@@ -1363,7 +1363,7 @@ Friend NotInheritable Class SilaWebSecureLink
             ' ready to complete, not live.
             If Not SilaWebLocalServer.IsElevated() Then
                 DiscardTunnelTokenFile(prepared.TokenFile)
-                SilaWebEvents.Add("جهّز سيلا رابط الشركة الموحد داخلها وخارجها: " & prepared.Host & "؛ يُكمل بزر «الرابط الموحد» في «خيارات متقدمة».")
+                VelratoWebEvents.Add("جهّز سيلا رابط الشركة الموحد داخلها وخارجها: " & prepared.Host & "؛ يُكمل بزر «الرابط الموحد» في «خيارات متقدمة».")
                 Return New SilaWebProvisionResult(True, "جهّز سيلا الرابط الموحد داخل الشركة وخارجها (" & prepared.Host & ")؛ يُكمل بزر «الرابط الموحد» في «خيارات متقدمة».")
             End If
             Return ConfigureTunnelNow(prepared)
@@ -1467,7 +1467,7 @@ Friend NotInheritable Class SilaWebSecureLink
             SaveTunnel(state)
         Catch ex As Exception
         End Try
-        If alive Then SilaWebEvents.Add("الرابط الموحد يعمل داخل الشركة وخارجها: https://" & state.Host & "/")
+        If alive Then VelratoWebEvents.Add("الرابط الموحد يعمل داخل الشركة وخارجها: https://" & state.Host & "/")
         Return alive
     End Function
 

@@ -48,7 +48,7 @@ Partial Public Class SilaWebSettingsControl
         SilaWebAvailability.RequireAvailable()
         ' The check runs before the repository is kept or any handler is attached. An ineligible
         ' licence gets no working panel.
-        If Not SilaPrivateFeatures.IsEligible Then Throw New UnauthorizedAccessException("هذه الميزة غير متاحة لهذا الترخيص.")
+        If Not VelratoPrivateFeatures.IsEligible Then Throw New UnauthorizedAccessException("هذه الميزة غير متاحة لهذا الترخيص.")
 
         repo = repository
 
@@ -93,14 +93,14 @@ Partial Public Class SilaWebSettingsControl
         ' Empty or blank messages are neither shown nor logged.
         If String.IsNullOrWhiteSpace(text) Then Exit Sub
         StatusLabel.Text = text
-        SilaWebEvents.Add(text)
+        VelratoWebEvents.Add(text)
         ShowEvents()
     End Sub
 
     ''' <summary>يحيط عمل الواجهة بنفس منطق سيلا: خطأ يُكتب في الشريط الرئيسي والأحداث.</summary>
     Private Sub Run(ByVal action As System.Action, ByVal success As String)
         ' When the licence is not eligible, nothing runs and nothing is written.
-        If Not SilaPrivateFeatures.IsEligible Then Exit Sub
+        If Not VelratoPrivateFeatures.IsEligible Then Exit Sub
         Try
             action()
             ' A success text is shown only if the action did not throw. Errors go through Note to
@@ -157,7 +157,7 @@ Partial Public Class SilaWebSettingsControl
 
     ' يفتح مركز المزامنة، أو ينشّطه إن كان مفتوحًا.
     Private Sub SyncCenterClicked(ByVal sender As Object, ByVal e As EventArgs)
-        If Not SilaPrivateFeatures.IsEligible Then Exit Sub
+        If Not VelratoPrivateFeatures.IsEligible Then Exit Sub
         Dim owner As Form = Me.FindForm()
         ' Only one sync centre window is kept. An open one is restored and brought to the front.
         For Each open As Form In Application.OpenForms
@@ -168,7 +168,7 @@ Partial Public Class SilaWebSettingsControl
             End If
         Next
         Dim center As New FrmSilaSyncCenter()
-        If owner IsNot Nothing Then SilaFormPlacement.CenterOnOwner(center, owner, False)
+        If owner IsNot Nothing Then VelratoFormPlacement.CenterOnOwner(center, owner, False)
         center.Show(owner)
     End Sub
 
@@ -304,7 +304,7 @@ Partial Public Class SilaWebSettingsControl
     ''' </summary>
     Private Sub UserToggled(ByVal sender As Object, ByVal e As DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs)
         ' Changes made while the grid is loading are ignored.
-        If loading OrElse Not SilaPrivateFeatures.IsEligible Then Exit Sub
+        If loading OrElse Not VelratoPrivateFeatures.IsEligible Then Exit Sub
         ' Only the two checkbox columns act.
         If e.Column IsNot ColWebEnabled AndAlso e.Column IsNot ColAiEnabled Then Exit Sub
 
@@ -318,7 +318,7 @@ Partial Public Class SilaWebSettingsControl
         ' The toggle runs on the UI thread, so the wait cursor covers the seat call.
         UseWaitCursor = True
         Try
-            message = If(aiColumn, SilaWebSeats.SetUserAi(repo, userNo, turnedOn, Nothing), SilaWebSeats.SetUserWeb(repo, userNo, turnedOn, Nothing))
+            message = If(aiColumn, VelratoWebSeats.SetUserAi(repo, userNo, turnedOn, Nothing), VelratoWebSeats.SetUserWeb(repo, userNo, turnedOn, Nothing))
             ' A successful toggle clears any earlier failure note for this user.
             userNotes.Remove(userNo)
         Catch ex As Exception
@@ -361,8 +361,8 @@ Partial Public Class SilaWebSettingsControl
     ''' يعرض المقاعد، ولا يسمح بتعديل مربعات الاختيار إلا في مسار النقاط.
     ''' </summary>
     Private Sub ShowSeats(users As DataTable, overflow As Integer)
-        Dim route As VelratoWebSeatRoute = SilaWebSeats.CurrentRoute()
-        Dim points As Boolean = SilaWebSeats.IsPointsRoute(route)
+        Dim route As VelratoWebSeatRoute = VelratoWebSeats.CurrentRoute()
+        Dim points As Boolean = VelratoWebSeats.IsPointsRoute(route)
         Dim summary As DataRow = repo.SeatSummary()
         ' Checkboxes are editable only on the points route. AI also needs a seat summary row.
         ColWebEnabled.OptionsColumn.AllowEdit = points
@@ -374,8 +374,8 @@ Partial Public Class SilaWebSettingsControl
     Friend Shared Function SeatsLine(route As VelratoWebSeatRoute, summary As DataRow, users As DataTable, overflow As Integer) As String
         ' With no route the seats label is empty.
         If route = VelratoWebSeatRoute.None Then Return ""
-        If Not SilaWebSeats.IsPointsRoute(route) Then
-            Return SilaWebSeats.RouteStopMessage() & ". تُضاف خدمات سيلا ويب وسيلا AI لهذه الشركة من مركز التفعيل."
+        If Not VelratoWebSeats.IsPointsRoute(route) Then
+            Return VelratoWebSeats.RouteStopMessage() & ". تُضاف خدمات سيلا ويب وسيلا AI لهذه الشركة من مركز التفعيل."
         End If
         If summary Is Nothing Then Return "اضغط «تشغيل سيلا ويب» لتظهر المقاعد: كل مستخدم سيلا ويب يشغل مقعد «سيلا ويب»، وسيلا AI يشغل مقعد «سيلا AI»."
 
@@ -390,7 +390,7 @@ Partial Public Class SilaWebSettingsControl
             End If
             Dim total = summary(If(web, "SeatsWebTotal", "SeatsAiTotal"))
             Dim free = summary(If(web, "SeatsWebFree", "SeatsAiFree"))
-            lines.Add("مقاعد " & SilaWebSeats.KindCaption(kind) & ": " & If(IsDBNull(total), "—", Convert.ToInt32(total).ToString()) &
+            lines.Add("مقاعد " & VelratoWebSeats.KindCaption(kind) & ": " & If(IsDBNull(total), "—", Convert.ToInt32(total).ToString()) &
                       " — يشغلها: " & If(occupant.Count = 0, "لا أحد", String.Join("، ", occupant)) &
                       " — متاح: " & If(IsDBNull(free), "—", Convert.ToInt32(free).ToString()))
         Next
@@ -444,7 +444,7 @@ Partial Public Class SilaWebSettingsControl
 
         ' تُضاف الأسطر إلى "آخر الأحداث" من آخرها، ويبقى الشريط سطرًا واحدًا.
         For i As Integer = lines.Count - 1 To 0 Step -1
-            SilaWebEvents.Add(lines(i))
+            VelratoWebEvents.Add(lines(i))
         Next
         StatusLabel.Text = "حالة الخدمة في «آخر الأحداث». آخر دورة للعامل: " & lastScan
         ShowEvents()
@@ -456,12 +456,12 @@ Partial Public Class SilaWebSettingsControl
     Private Sub ShowEvents()
         If Me.IsDisposed Then Exit Sub
         Try
-            Dim stamp As Long = SilaWebEvents.Stamp()
+            Dim stamp As Long = VelratoWebEvents.Stamp()
             ' The memo is redrawn only when the log stamp changes. The initial -1 makes the first
             ' call draw.
             If stamp = eventsStamp Then Exit Sub
             eventsStamp = stamp
-            EventsMemo.Text = String.Join(vbCrLf, SilaWebEvents.Recent(30))
+            EventsMemo.Text = String.Join(vbCrLf, VelratoWebEvents.Recent(30))
         Catch ex As IO.IOException
         Catch ex As UnauthorizedAccessException
         End Try
@@ -469,7 +469,7 @@ Partial Public Class SilaWebSettingsControl
 
     Private Sub CopyEventsClicked(ByVal sender As Object, ByVal e As EventArgs)
         Try
-            Clipboard.SetText(String.Join(vbCrLf, SilaWebEvents.Recent(200)))
+            Clipboard.SetText(String.Join(vbCrLf, VelratoWebEvents.Recent(200)))
             StatusLabel.Text = "نُسخ سجل سيلا ويب؛ ألصقه في رسالة الدعم."
         Catch ex As Runtime.InteropServices.ExternalException
             StatusLabel.Text = "الحافظة مشغولة الآن؛ اضغط «نسخ السجل» بعد لحظة."
@@ -484,7 +484,7 @@ Partial Public Class SilaWebSettingsControl
     Private Function OneClickHost() As ISilaWebOneClickHost
         ' The two-argument If returns TestHost when it is set and builds this company's host
         ' otherwise.
-        Return If(SilaWebOneClick.TestHost, New VelratoWebOneClickHost(repo, Convert.ToString(SysCompanyName)))
+        Return If(VelratoWebOneClick.TestHost, New VelratoWebOneClickHost(repo, Convert.ToString(SysCompanyName)))
     End Function
 
     ''' <summary>يضبط حالة التشغيل الجاري وزرَّي التشغيل والإلغاء.</summary>
@@ -521,7 +521,7 @@ Partial Public Class SilaWebSettingsControl
     ''' <summary>«تشغيل سيلا ويب» في الخلفية، تظهر خطواته سطرًا سطرًا ثم نتيجته.</summary>
     Private Async Sub RunClicked(ByVal sender As Object, ByVal e As EventArgs)
         ' Blocks a second run, for example from a double click, while one is in progress.
-        If busy OrElse Not SilaPrivateFeatures.IsEligible Then Exit Sub
+        If busy OrElse Not VelratoPrivateFeatures.IsEligible Then Exit Sub
         cancellation = New CancellationTokenSource()
         Dim token As CancellationToken = cancellation.Token
         SetBusy(True)
@@ -531,10 +531,10 @@ Partial Public Class SilaWebSettingsControl
         LinkQr.Visible = False
         StepsLabel.Visible = True
         StatusLabel.Text = "يجهّز سيلا كل شيء بنفسه؛ يطلب ويندوز إذن المسؤول مرة واحدة فقط إن لزم تثبيت الخادم أو ربطه."
-        SilaWebEvents.Add("بدأ «تشغيل سيلا ويب».")
+        VelratoWebEvents.Add("بدأ «تشغيل سيلا ويب».")
         Dim outcome As SilaWebOneClickOutcome = Nothing
         Try
-            outcome = Await Task.Run(Function() SilaWebOneClick.Run(host, "", AddressOf ReportProgress, token))
+            outcome = Await Task.Run(Function() VelratoWebOneClick.Run(host, "", AddressOf ReportProgress, token))
         Catch ex As Exception
             ' The control may have been closed during the await. Nothing on it is touched then.
             If IsDisposed Then Exit Sub
@@ -585,7 +585,7 @@ Partial Public Class SilaWebSettingsControl
     Private Async Sub RefreshState(Optional ByVal withLocal As Boolean = False)
         Dim host As ISilaWebOneClickHost = OneClickHost()
         Try
-            Dim outcome As SilaWebOneClickOutcome = Await Task.Run(Function() SilaWebOneClick.ReadState(host))
+            Dim outcome As SilaWebOneClickOutcome = Await Task.Run(Function() VelratoWebOneClick.ReadState(host))
             If IsDisposed Then Exit Sub
             ' While a run is in progress, its own progress and outcome own the state fields, so a
             ' background read is discarded.
@@ -606,7 +606,7 @@ Partial Public Class SilaWebSettingsControl
     ''' ينفّذ أمرًا محليًا في الخلفية (إن وُجد) ثم يقرأ حالة الخادم والرابط الآمن ويعرضها.
     ''' </summary>
     Private Async Sub RunLocal(ByVal work As Func(Of String))
-        If Not SilaPrivateFeatures.IsEligible Then Exit Sub
+        If Not VelratoPrivateFeatures.IsEligible Then Exit Sub
         ' A refresh with no command (work is Nothing) may run during a one-click run but never
         ' alongside another local read, and it is dropped silently. A command is refused with a
         ' message while either kind of work is running.
@@ -905,7 +905,7 @@ Partial Public Class SilaWebSettingsControl
     End Function
 
     Private Sub LocalSetupClicked(ByVal sender As Object, ByVal e As EventArgs)
-        If Not SilaPrivateFeatures.IsEligible Then Exit Sub
+        If Not VelratoPrivateFeatures.IsEligible Then Exit Sub
         Dim connectionString As String = repo.ConnectionString
         ' The company name is captured before the background work for the same reason.
         Dim companyName As String = Convert.ToString(SysCompanyName)

@@ -156,7 +156,7 @@ Public NotInheritable Class SilaWebWorker
             ' A disabled service-web route must keep its last-good data and
             ' settings discoverable, but it should not start new phone sync.
             ' Re-read on open so admin changes take effect during the pause.
-            Dim webRoute As Boolean = SilaWebSeats.RouteAllowsWeb()
+            Dim webRoute As Boolean = VelratoWebSeats.RouteAllowsWeb()
             ' The conditional UPDATE is a single atomic claim. It succeeds only when no unexpired
             ' lease exists, and the lease lasts two minutes unless renewed.
             Using cmd = VelratoStoreRepository.Cmd(sql, Nothing, "UPDATE sila_web.WorkerLease SET Token=@t,UntilUtc=DATEADD(minute,2,SYSUTCDATETIME()) WHERE Id=1 AND (UntilUtc IS NULL OR UntilUtc<SYSUTCDATETIME())", "@t", ownerToken)
@@ -172,9 +172,9 @@ Public NotInheritable Class SilaWebWorker
                 wakeColumnReady = Convert.ToInt32(heartbeat.ExecuteScalar())
             End Using
             Try
-                SilaWebSeats.MarkWebRoute(sql, webRoute)
+                VelratoWebSeats.MarkWebRoute(sql, webRoute)
                 If Not webRoute Then
-                    LastState = SilaWebSeats.RouteStopMessage()
+                    LastState = VelratoWebSeats.RouteStopMessage()
                     ' The lease was taken, so the Finally block still publishes this message and
                     ' releases it.
                     Return 15
@@ -235,7 +235,7 @@ Public NotInheritable Class SilaWebWorker
                 ' Extra browser seats are inventory/status controls. A brief
                 ' maintenance/failover should not stop pending web requests.
                 Try
-                    SilaWebSeats.SyncIfDue(connection)
+                    VelratoWebSeats.SyncIfDue(connection)
                 Catch ex As SqlException
                     Trace.WriteLine("Sila Web seat sync skipped. Number=" & ex.Number.ToString())
                 End Try

@@ -4,12 +4,12 @@ Friend NotInheritable Class SilaWhatsAppBatchRecipient
 
     Friend Sub New(ByVal recipient As String, ByVal consentAccountId As Long)
         ' The number is normalized once here, so RecipientE164 always holds the normalized form.
-        _recipientE164 = SilaWhatsAppE164.Normalize(recipient)
+        _recipientE164 = VelratoWhatsAppE164.Normalize(recipient)
         _consentAccountId = consentAccountId
     End Sub
 
     Friend Sub New(ByVal recipient As String)
-        _recipientE164 = SilaWhatsAppE164.Normalize(recipient)
+        _recipientE164 = VelratoWhatsAppE164.Normalize(recipient)
         ' Without a consent account, the account id is zero.
         _consentAccountId = 0L
     End Sub

@@ -99,13 +99,13 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
             .IsEligible = True
         }
         Try
-            candidate.RecipientE164 = SilaWhatsAppE164.Normalize(candidate.OriginalPhone)
+            candidate.RecipientE164 = VelratoWhatsAppE164.Normalize(candidate.OriginalPhone)
             ' The candidate is compared against every existing row, including excluded ones.
             ' Existing rows whose number cannot be normalized are skipped here, not rejected.
             If rows.Any(Function(item)
                             Try
                                 Return String.Equals(
-                                    SilaWhatsAppE164.Normalize(If(String.IsNullOrWhiteSpace(item.RecipientE164), item.OriginalPhone, item.RecipientE164)),
+                                    VelratoWhatsAppE164.Normalize(If(String.IsNullOrWhiteSpace(item.RecipientE164), item.OriginalPhone, item.RecipientE164)),
                                     candidate.RecipientE164,
                                     StringComparison.Ordinal)
                             Catch ex As ArgumentException
@@ -204,17 +204,17 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
         Dim safeCountryCode = NormalizeCountryCode(countryCode)
         ' Numbers starting with + or 00 are already international and bypass the country code.
         If rawPhone.StartsWith("+", StringComparison.Ordinal) OrElse rawPhone.StartsWith("00", StringComparison.Ordinal) Then
-            Return SilaWhatsAppE164.Normalize(rawPhone)
+            Return VelratoWhatsAppE164.Normalize(rawPhone)
         End If
         ' Digits that already begin with the country code are taken as international. With the
         ' default 218, 218912345678 becomes +218912345678.
         If rawPhone.StartsWith(safeCountryCode, StringComparison.Ordinal) Then
-            Return SilaWhatsAppE164.Normalize("+" & rawPhone)
+            Return VelratoWhatsAppE164.Normalize("+" & rawPhone)
         End If
         ' Local trunk zeros are dropped before the code is prefixed. For example, 091-234 5678
         ' becomes +218912345678.
         rawPhone = rawPhone.TrimStart("0"c)
-        Return SilaWhatsAppE164.Normalize("+" & safeCountryCode & rawPhone)
+        Return VelratoWhatsAppE164.Normalize("+" & safeCountryCode & rawPhone)
     End Function
 
     Private Shared Function NormalizeCountryCode(value As String) As String
@@ -297,7 +297,7 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
                 .Selected = item IsNot Nothing AndAlso item.Selected
             }
             Try
-                row.RecipientE164 = SilaWhatsAppE164.Normalize(row.OriginalPhone)
+                row.RecipientE164 = VelratoWhatsAppE164.Normalize(row.OriginalPhone)
                 ' Unlike ApplyImport, duplicate and invalid rows stay in the returned list.
                 ' IsEligible is left untouched for them, and only the first occurrence of a number
                 ' is marked eligible.
@@ -344,7 +344,7 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
                 Try
                     ' A stored RecipientE164 is preferred; OriginalPhone is used only when it is
                     ' blank.
-                    row.RecipientE164 = SilaWhatsAppE164.Normalize(If(String.IsNullOrWhiteSpace(row.RecipientE164), row.OriginalPhone, row.RecipientE164))
+                    row.RecipientE164 = VelratoWhatsAppE164.Normalize(If(String.IsNullOrWhiteSpace(row.RecipientE164), row.OriginalPhone, row.RecipientE164))
                 Catch ex As ArgumentException
                     Reject(row, "رقم غير صالح", result)
                     Continue For
@@ -379,7 +379,7 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
                 .Selected = item IsNot Nothing AndAlso item.Selected
             }
             Try
-                row.RecipientE164 = SilaWhatsAppE164.Normalize(row.OriginalPhone)
+                row.RecipientE164 = VelratoWhatsAppE164.Normalize(row.OriginalPhone)
             Catch ex As ArgumentException
                 ' Rejected inputs go only to RejectedRows, so Rows holds just the eligible new
                 ' inputs plus the surviving existing rows.
@@ -480,8 +480,8 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
         If isClosing OrElse expectedGeneration <> currentGeneration Then Return False
         Try
             Return String.Equals(
-                SilaWhatsAppE164.Normalize(expectedRecipient),
-                SilaWhatsAppE164.Normalize(currentRecipient),
+                VelratoWhatsAppE164.Normalize(expectedRecipient),
+                VelratoWhatsAppE164.Normalize(currentRecipient),
                 StringComparison.Ordinal)
         Catch ex As Exception
             Return False
@@ -534,7 +534,7 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
                 ' The recipient is normalized so that different spellings of one number give the
                 ' same fingerprint. An invalid number throws out of this method, because Normalize
                 ' is not guarded here.
-                WriteCanonicalText(writer, SilaWhatsAppE164.Normalize(recipient))
+                WriteCanonicalText(writer, VelratoWhatsAppE164.Normalize(recipient))
                 ' The message text is not trimmed, so leading or trailing whitespace changes the
                 ' fingerprint.
                 WriteCanonicalText(writer, If(messageText, String.Empty))
@@ -605,7 +605,7 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
                 For Each row In sendable
                     ' RecipientE164 is normalized again, so a stored raw value still fingerprints
                     ' in canonical form. An invalid value throws out of this method.
-                    WriteCanonicalText(writer, SilaWhatsAppE164.Normalize(row.RecipientE164))
+                    WriteCanonicalText(writer, VelratoWhatsAppE164.Normalize(row.RecipientE164))
                     writer.Write(CInt(row.PhoneVerificationState))
                 Next
                 WriteCanonicalText(writer, If(messageText, String.Empty))
@@ -706,13 +706,13 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
         If options Is Nothing Then Throw New ArgumentNullException(NameOf(options))
         If sampleLimit < 0 Then Throw New ArgumentOutOfRangeException(NameOf(sampleLimit))
 
-        Dim samples As New List(Of SilaWhatsAppBatchPreviewRecipient)()
+        Dim samples As New List(Of VelratoWhatsAppBatchPreviewRecipient)()
         For Each row In If(rows, Enumerable.Empty(Of VelratoWhatsAppImportRow)())
             If row Is Nothing OrElse Not row.Selected OrElse Not row.IsEligible Then Continue For
             ' Samples are the first selected, eligible rows, up to sampleLimit. Skipped rows do
             ' not use up the limit, and a limit of 0 gives no samples.
             If samples.Count >= sampleLimit Then Exit For
-            samples.Add(New SilaWhatsAppBatchPreviewRecipient(row.Name, row.RecipientE164))
+            samples.Add(New VelratoWhatsAppBatchPreviewRecipient(row.Name, row.RecipientE164))
         Next
 
         Return New VelratoWhatsAppBatchPreviewModel(
@@ -742,11 +742,11 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
         End If
         If sampleLimit < 0 Then Throw New ArgumentOutOfRangeException(NameOf(sampleLimit))
 
-        Dim samples As New List(Of SilaWhatsAppBatchPreviewRecipient)()
+        Dim samples As New List(Of VelratoWhatsAppBatchPreviewRecipient)()
         For Each row In If(rows, Enumerable.Empty(Of VelratoWhatsAppImportRow)())
             If row Is Nothing OrElse Not row.Selected OrElse Not row.IsEligible Then Continue For
             If samples.Count >= sampleLimit Then Exit For
-            samples.Add(New SilaWhatsAppBatchPreviewRecipient(row.Name, row.RecipientE164))
+            samples.Add(New VelratoWhatsAppBatchPreviewRecipient(row.Name, row.RecipientE164))
         Next
 
         Return New VelratoWhatsAppBatchPreviewModel(
@@ -821,7 +821,7 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
             Return "WA_ATTACHMENT_KIND_NOT_ALLOWED"
         End If
         ' An empty result means valid; a Nothing from the policy is read as valid too.
-        Return If(SilaWhatsAppAttachmentPolicy.ValidateMetadata(attachment), String.Empty)
+        Return If(VelratoWhatsAppAttachmentPolicy.ValidateMetadata(attachment), String.Empty)
     End Function
 
     Public Shared Function BuildAttachment(
@@ -844,7 +844,7 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
         ' attachment built here.
         attachment.SizeBytes = content.Length
         attachment.ActualSizeBytes = content.Length
-        Dim problem = SilaWhatsAppAttachmentPolicy.ValidateMetadata(attachment)
+        Dim problem = VelratoWhatsAppAttachmentPolicy.ValidateMetadata(attachment)
         If Not String.IsNullOrWhiteSpace(problem) Then Throw New InvalidOperationException(problem)
         Return attachment
     End Function
@@ -959,7 +959,7 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
         Try
             ' The number is normalized before the callback sees it. An invalid number, a thrown
             ' error or a null result all map to Unverified, never to an exception.
-            Dim result = Await verify(SilaWhatsAppE164.Normalize(recipient)).ConfigureAwait(False)
+            Dim result = Await verify(VelratoWhatsAppE164.Normalize(recipient)).ConfigureAwait(False)
             If result Is Nothing Then Return SilaWhatsAppPhoneVerificationState.Unverified
             Return If(result.Exists, SilaWhatsAppPhoneVerificationState.OnWhatsApp, SilaWhatsAppPhoneVerificationState.NotOnWhatsApp)
         Catch ex As Exception

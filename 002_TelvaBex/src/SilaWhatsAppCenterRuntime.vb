@@ -67,7 +67,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
         _centerRepository = New VelratoWhatsAppCenterRepository(connectionString)
         _authorization = authorization
         _resourceAuthorization = resourceAuthorization
-        _campaignStore = If(campaignStore, New SilaWhatsAppCampaignRepository(connectionString, authorization))
+        _campaignStore = If(campaignStore, New VelratoWhatsAppCampaignRepository(connectionString, authorization))
         ' When no check is injected, recovery is detected with IsSessionRecoveryPending on
         ' this instance.
         If recoveryPending Is Nothing Then
@@ -80,9 +80,9 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
         ' key, so all of these refer to one device in one database.
         _sessionCreateReservationKey = SilaWhatsAppDeviceIdentity.BuildFingerprint(databaseIdentity, deviceFingerprint)
         Dim ownerKey = _sessionCreateReservationKey
-        _administrationCoordinator = New SilaWhatsAppAdministrationOperationCoordinator(
+        _administrationCoordinator = New VelratoWhatsAppAdministrationOperationCoordinator(
                 keyStore.ProtectedDirectoryPath,
-                New SilaWhatsAppRestrictiveFileSecurityPolicy(),
+                New VelratoWhatsAppRestrictiveFileSecurityPolicy(),
                 databaseIdentity,
                 deviceFingerprint,
                 Nothing,
@@ -111,9 +111,9 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
             Function(token) _worker.ProcessOneAsync(deviceFingerprint, token),
             Nothing,
             SilaWhatsAppWorkerLifecycle.DefaultMaxIdleDelay)
-        _administration = SilaWhatsAppSessionAdministrationFactory.Create(
+        _administration = VelratoWhatsAppSessionAdministrationFactory.Create(
             authenticatedUserNumber, databaseIdentity, deviceFingerprint, authorization, provider, keyStore,
-            _centerRepository, repository, SilaWhatsAppApplicationWorkerHost.CreateQuiescenceController(ownerKey),
+            _centerRepository, repository, VelratoWhatsAppApplicationWorkerHost.CreateQuiescenceController(ownerKey),
             resourceAuthorization)
     End Sub
 
@@ -248,7 +248,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
         ' authorization error, not a recovery error.
         EnsureMutationAccess()
         If _recoveryPending() Then
-            Throw New SilaWhatsAppSessionRecoveryRequiredException()
+            Throw New VelratoWhatsAppSessionRecoveryRequiredException()
         End If
 
         ' The recipient is stored as given. Unlike CreateBatch, it is not normalized, and
@@ -279,7 +279,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
         ' nothing about argument validity.
         EnsureMutationAccess()
         If _recoveryPending() Then
-            Throw New SilaWhatsAppSessionRecoveryRequiredException()
+            Throw New VelratoWhatsAppSessionRecoveryRequiredException()
         End If
         If options Is Nothing OrElse options.BatchId = Guid.Empty Then
             Throw New ArgumentException("A batch id is required.", NameOf(options))
@@ -296,7 +296,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
                 Throw New ArgumentException("Every campaign recipient is required.", NameOf(recipients))
             End If
 
-            Dim normalizedRecipient = SilaWhatsAppE164.Normalize(recipient.RecipientE164)
+            Dim normalizedRecipient = VelratoWhatsAppE164.Normalize(recipient.RecipientE164)
             requests.Add(New SilaWhatsAppEnqueueRequest() With {
                 .RequestId = Guid.Empty,
                 .BatchId = options.BatchId,
@@ -483,7 +483,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
             As SilaWhatsAppCenterDeviceState
         If operation IsNot Nothing Then operation.EnsureCurrent()
         EnsureAdministratorAccess()
-        If _keyStore.HasAnyRecovery() Then Throw New SilaWhatsAppSessionRecoveryRequiredException()
+        If _keyStore.HasAnyRecovery() Then Throw New VelratoWhatsAppSessionRecoveryRequiredException()
         Dim state = _centerRepository.ReadDevice(_deviceFingerprint)
         If state Is Nothing OrElse Not state.Exists Then Throw New InvalidOperationException("WA_DEVICE_STATE_MISSING")
         If Not state.IsEnabled Then Throw New InvalidOperationException("WA_DEVICE_DISABLED")
@@ -704,7 +704,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
         Try
             Return _administration.UnlinkPendingDeletionLocally(_authenticatedUserNumber)
         Catch ex As Exception
-            SilaWhatsAppRuntimeComposition.RecordFailure(
+            VelratoWhatsAppRuntimeComposition.RecordFailure(
                 ex,
                 "WA_PENDING_DELETION_UNLINK_FAILED")
             Return False
@@ -761,7 +761,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
 
     Private Function RequireSessionOperationState(providedSessionId As String) As SilaWhatsAppCenterDeviceState
         If _keyStore.HasAnyRecovery() Then
-            Throw New SilaWhatsAppSessionRecoveryRequiredException()
+            Throw New VelratoWhatsAppSessionRecoveryRequiredException()
         End If
         Dim state = _centerRepository.ReadDevice(_deviceFingerprint)
         If state Is Nothing OrElse Not state.Exists Then Throw New InvalidOperationException("WA_DEVICE_STATE_MISSING")
@@ -792,7 +792,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
             Throw New InvalidOperationException("WA_ADMIN_STATE_CHANGED")
         End If
         If _keyStore.HasAnyRecovery() Then
-            Throw New SilaWhatsAppSessionRecoveryRequiredException()
+            Throw New VelratoWhatsAppSessionRecoveryRequiredException()
         End If
     End Sub
 
@@ -979,12 +979,12 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
                          ' An incomplete result is recorded under its own diagnostic code,
                          ' wrapped so it carries that code as the message.
                          If Not result.Completed Then
-                             SilaWhatsAppRuntimeComposition.RecordFailure(
+                             VelratoWhatsAppRuntimeComposition.RecordFailure(
                                  New InvalidOperationException(result.DiagnosticCode),
                                  result.DiagnosticCode)
                          End If
                      Catch ex As Exception
-                         SilaWhatsAppRuntimeComposition.RecordFailure(
+                         VelratoWhatsAppRuntimeComposition.RecordFailure(
                              ex, "WA_PENDING_DELETION_REPAIR_FAILED")
                      End Try
                  End Function)

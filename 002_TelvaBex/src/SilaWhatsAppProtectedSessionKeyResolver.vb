@@ -21,7 +21,7 @@ Friend NotInheritable Class SilaWhatsAppProtectedSessionKeyResolver
     End Sub
 
     Public Function GetSessionApiKey(ByVal sessionId As String) As String Implements ISilaWhatsAppSessionApiKeyResolver.GetSessionApiKey
-        Return SilaWhatsAppSessionCredentialSource.LoadForDispatch(_store, _routing, sessionId)
+        Return VelratoWhatsAppSessionCredentialSource.LoadForDispatch(_store, _routing, sessionId)
     End Function
 
     Public Function IsRecoveryPending(ByVal sessionId As String) As Boolean Implements ISilaWhatsAppSessionRecoveryGate.IsRecoveryPending

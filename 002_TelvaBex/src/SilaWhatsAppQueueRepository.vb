@@ -127,7 +127,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
             Throw New InvalidOperationException("SILA_WHATSAPP_ENQUEUE_UNAUTHORIZED")
         End If
         ' The recipient is stored in canonical form, and replays compare against that form.
-        Dim normalizedRecipient As String = SilaWhatsAppE164.Normalize(queueRequest.RecipientE164)
+        Dim normalizedRecipient As String = VelratoWhatsAppE164.Normalize(queueRequest.RecipientE164)
         Using connection As New SqlConnection(_connectionString)
             connection.Open()
             Using transaction = connection.BeginTransaction(IsolationLevel.Serializable)
@@ -283,7 +283,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
                 mobile = If(reader.IsDBNull(1), String.Empty, reader.GetString(1))
             End Using
         End Using
-        If Not SilaWhatsAppE164.IsMissingAccountPhone(country, mobile) Then Return
+        If Not VelratoWhatsAppE164.IsMissingAccountPhone(country, mobile) Then Return
         ' The in-transaction guard is used when a user id and that guard are both present.
         ' Otherwise the plain guard decides. With no user id or no guard, the save is denied.
         If Not If(request.UserId.HasValue AndAlso AccountPhoneSaveWithinAllowed IsNot Nothing,
@@ -295,7 +295,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
             job.AccountPhoneSaveDenied = True
             Return
         End If
-        SilaWhatsAppE164.ToAccountFields(recipient, country, mobile)
+        VelratoWhatsAppE164.ToAccountFields(recipient, country, mobile)
         ' Edit stamps use the local clock split into date and time columns, unlike the UTC stamps
         ' on queue rows.
         Dim saveDate As Date = Date.Now
@@ -529,7 +529,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
         ' The real length is set before policy validation, so the policy sees the payload's size
         ' and not only the declared one.
         attachment.ActualSizeBytes = If(attachment.TemporaryBytes Is Nothing, 0L, CLng(attachment.TemporaryBytes.Length))
-        Dim validation = SilaWhatsAppAttachmentPolicy.ValidateMetadata(attachment)
+        Dim validation = VelratoWhatsAppAttachmentPolicy.ValidateMetadata(attachment)
         If Not String.IsNullOrWhiteSpace(validation) Then Throw New InvalidOperationException(validation)
         ' The name must be a bare file name. Any directory part makes Path.GetFileName differ from
         ' it.
@@ -969,7 +969,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
                     }
                     ' Metadata that fails policy is returned with its diagnostic and without
                     ' bytes.
-                    attachment.ValidationDiagnosticCode = SilaWhatsAppAttachmentPolicy.ValidateMetadata(attachment)
+                    attachment.ValidationDiagnosticCode = VelratoWhatsAppAttachmentPolicy.ValidateMetadata(attachment)
                     If Not String.IsNullOrWhiteSpace(attachment.ValidationDiagnosticCode) Then
                         Return attachment
                     End If
@@ -1230,7 +1230,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
         Dim count = ExecuteScalarInt(
             "SELECT COUNT(*) FROM dbo.TblWhatsAppOutbox WHERE BatchId=@Batch AND JobStatus=0",
             New SqlParameter("@Batch", SqlDbType.UniqueIdentifier) With {.Value = batchId})
-        If Not New SilaWhatsAppCampaignRepository(_connectionString, _authorizationPolicy).Pause(batchId) Then Return 0
+        If Not New VelratoWhatsAppCampaignRepository(_connectionString, _authorizationPolicy).Pause(batchId) Then Return 0
         Return count
     End Function
 
@@ -1240,7 +1240,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
         Dim count = ExecuteScalarInt(
             "SELECT COUNT(*) FROM dbo.TblWhatsAppOutbox WHERE BatchId=@Batch AND JobStatus=0",
             New SqlParameter("@Batch", SqlDbType.UniqueIdentifier) With {.Value = batchId})
-        If Not New SilaWhatsAppCampaignRepository(_connectionString, _authorizationPolicy).Resume(batchId) Then Return 0
+        If Not New VelratoWhatsAppCampaignRepository(_connectionString, _authorizationPolicy).Resume(batchId) Then Return 0
         Return count
     End Function
     ''' <summary>Cancels all queued/claimed jobs and lifetime-cancels any live batch.</summary>
@@ -1251,7 +1251,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
         Dim count = ExecuteScalarInt(
             "SELECT COUNT(*) FROM dbo.TblWhatsAppOutbox WHERE BatchId=@Batch AND JobStatus IN (0,1,2)",
             New SqlParameter("@Batch", SqlDbType.UniqueIdentifier) With {.Value = batchId})
-        If Not New SilaWhatsAppCampaignRepository(_connectionString, _authorizationPolicy).Cancel(batchId) Then Return 0
+        If Not New VelratoWhatsAppCampaignRepository(_connectionString, _authorizationPolicy).Cancel(batchId) Then Return 0
         Return count
     End Function
 

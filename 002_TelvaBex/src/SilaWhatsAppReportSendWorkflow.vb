@@ -215,7 +215,7 @@ Public NotInheritable Class SilaWhatsAppReportSendWorkflow
 
     Private Shared Function NormalizeReportRecipient(ByVal recipient As String) As String
         Try
-            Return SilaWhatsAppE164.Normalize(recipient)
+            Return VelratoWhatsAppE164.Normalize(recipient)
         Catch ex As Exception
             ' Any exception from Normalize is reported as this single code.
             Throw New InvalidOperationException("WA_REPORT_RECIPIENT_INVALID")
@@ -256,7 +256,7 @@ Public NotInheritable Class SilaWhatsAppRecipientPhoneWorkflow
     End Sub
 
     Public Shared Function NeedsPhone(ByVal countryCode As String, ByVal phone As String) As Boolean
-        Return SilaWhatsAppE164.IsMissingAccountPhone(countryCode, phone)
+        Return VelratoWhatsAppE164.IsMissingAccountPhone(countryCode, phone)
     End Function
 
     Public Shared Function TryResolve(ByVal countryCode As String,

@@ -67,7 +67,7 @@ Public NotInheritable Class SilaWorkspaceAuthorizationSnapshot
     End Function
 
     Public Function Refresh() As SilaWorkspaceAuthorizationSnapshot
-        Return SilaWorkspaceAuthorizationService.Refresh(Me)
+        Return VelratoWorkspaceAuthorizationService.Refresh(Me)
     End Function
 
 End Class

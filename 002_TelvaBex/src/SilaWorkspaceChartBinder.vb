@@ -50,8 +50,8 @@ Public NotInheritable Class SilaWorkspaceChartBinder
                 SilaWorkspacePerformanceTrace.Write("chart.schema_rejected", traceKey, $"durationMs={totalStopwatch.ElapsedMilliseconds}")
                 Return False
             End If
-            SilaWorkspaceChartPresentation.Apply(chart, chartBinding)
-            Dim series = SilaWorkspaceChartPresentation.SelectSeries(chart, chartBinding)
+            VelratoWorkspaceChartPresentation.Apply(chart, chartBinding)
+            Dim series = VelratoWorkspaceChartPresentation.SelectSeries(chart, chartBinding)
             ' This return, like every other path, still passes through the Finally block that ends
             ' initialization and resumes layout.
             If series Is Nothing Then
@@ -72,7 +72,7 @@ Public NotInheritable Class SilaWorkspaceChartBinder
                 traceKey,
                 $"durationMs={totalStopwatch.ElapsedMilliseconds};rows={If(source Is Nothing, 0, source.Rows.Count)}")
             ' Only successful binds report their duration.
-            SilaWorkspaceIdleAutoLoadCoordinator.ReportBindingDuration(totalStopwatch.ElapsedMilliseconds)
+            VelratoWorkspaceIdleAutoLoadCoordinator.ReportBindingDuration(totalStopwatch.ElapsedMilliseconds)
             Return True
         Catch ex As Exception
             totalStopwatch.Stop()
@@ -148,7 +148,7 @@ Public NotInheritable Class SilaWorkspaceChartBinder
                 End If
             Next
 
-            SilaWorkspaceChartPresentation.Apply(chart, chartBinding)
+            VelratoWorkspaceChartPresentation.Apply(chart, chartBinding)
 
             For Each binding In activeSeries
                 binding.Series.ArgumentDataMember = binding.ArgumentMember
@@ -167,7 +167,7 @@ Public NotInheritable Class SilaWorkspaceChartBinder
                 "chart.bind_series",
                 traceKey,
                 $"durationMs={totalStopwatch.ElapsedMilliseconds};rows={If(source Is Nothing, 0, source.Rows.Count)};series={activeSeries.Count}")
-            SilaWorkspaceIdleAutoLoadCoordinator.ReportBindingDuration(totalStopwatch.ElapsedMilliseconds)
+            VelratoWorkspaceIdleAutoLoadCoordinator.ReportBindingDuration(totalStopwatch.ElapsedMilliseconds)
             Return True
         Catch ex As Exception
             totalStopwatch.Stop()

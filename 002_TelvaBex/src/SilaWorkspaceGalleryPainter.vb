@@ -35,8 +35,8 @@ Public NotInheritable Class SilaWorkspaceGalleryPainter
             End Using
 
             Using cardPath = CreateRoundedRectangle(contentBounds, 8)
-                Using brush = New System.Drawing.SolidBrush(SilaWorkspaceThemeHelper.WindowColor)
-                    Using pen = New System.Drawing.Pen(SilaWorkspaceThemeHelper.BorderColor)
+                Using brush = New System.Drawing.SolidBrush(VelratoWorkspaceThemeHelper.WindowColor)
+                    Using pen = New System.Drawing.Pen(VelratoWorkspaceThemeHelper.BorderColor)
                         graphics.FillPath(brush, cardPath)
                         graphics.DrawPath(pen, cardPath)
                     End Using
@@ -53,7 +53,7 @@ Public NotInheritable Class SilaWorkspaceGalleryPainter
         If e Is Nothing OrElse e.Cache Is Nothing Then
             Return
         End If
-        Using brush = New System.Drawing.SolidBrush(SilaWorkspaceThemeHelper.ControlColor)
+        Using brush = New System.Drawing.SolidBrush(VelratoWorkspaceThemeHelper.ControlColor)
             e.Cache.Graphics.FillRectangle(brush, e.Bounds)
         End Using
     End Sub

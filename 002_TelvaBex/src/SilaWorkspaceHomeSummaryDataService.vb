@@ -44,7 +44,7 @@ Public NotInheritable Class SilaWorkspaceHomeSummaryDataService
         cancellationToken.ThrowIfCancellationRequested()
         Dim result = CreateResultTable()
 
-        Dim currentUser = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim currentUser = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         ' A negative user number yields an empty table and no query.
         If currentUser < 0 Then
             Return result
@@ -73,7 +73,7 @@ Public NotInheritable Class SilaWorkspaceHomeSummaryDataService
             New SqlParameter("@user", SqlDbType.BigInt) With {.Value = currentUser},
             New SqlParameter("@since", SqlDbType.Date) With {.Value = Date.Today.AddDays(-PendingDays)}
         }
-        Dim raw = Await SilaReadOnlyDataLoader.ExecuteDataTableAsync(
+        Dim raw = Await VelratoReadOnlyDataLoader.ExecuteDataTableAsync(
             SQL,
             params,
             CommandTimeoutSeconds,

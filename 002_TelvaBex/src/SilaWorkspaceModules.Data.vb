@@ -24,7 +24,7 @@ Friend NotInheritable Class SilaWorkspaceSectionDataLoader
         ) As Task(Of SilaWorkspaceSectionLoadResult)
 
         Try
-            Dim dataSet = Await SilaReadOnlyDataLoader.ExecuteDataSetAsync(
+            Dim dataSet = Await VelratoReadOnlyDataLoader.ExecuteDataSetAsync(
                 {sql},
                 parameters,
                 45,

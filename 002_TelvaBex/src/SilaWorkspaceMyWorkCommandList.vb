@@ -102,7 +102,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkCommandList
         ' A failed SVG render falls back to the raster image instead of aborting the build.
         Try
             If svgImage IsNot Nothing Then
-                actionImage = SilaWorkspaceThemeHelper.RenderSvgIcon(svgImage, iconSize)
+                actionImage = VelratoWorkspaceThemeHelper.RenderSvgIcon(svgImage, iconSize)
             End If
         Catch ex As Exception
             actionImage = Nothing

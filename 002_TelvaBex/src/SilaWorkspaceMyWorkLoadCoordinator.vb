@@ -82,7 +82,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkLoadCoordinator
         Catch ex As Exception
             ' The error notice is shown only for the current, uncancelled load.
             If Not IsCurrent(ownerVersion) OrElse ownerToken.IsCancellationRequested Then Return
-            _view.ShowNotice("تعذر تحميل مستنداتك الآن. " & SilaFailureDiagnostics.CustomerMessage(ex.Message, "أعد المحاولة."), True)
+            _view.ShowNotice("تعذر تحميل مستنداتك الآن. " & VelratoFailureDiagnostics.CustomerMessage(ex.Message, "أعد المحاولة."), True)
         Finally
             ' Only the newest load clears the busy state; an older load that finishes late leaves
             ' it alone.

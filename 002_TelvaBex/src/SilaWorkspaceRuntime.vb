@@ -46,7 +46,7 @@ Public NotInheritable Class SilaWorkspaceDynamicRibbonManager
         _loadScopeIdentity = documentScopeIdentity
         ' Session and permission identity are recorded here so that IsCurrent can reject the load
         ' if either changes before it finishes.
-        _loadPermissionIdentity = SilaWorkspaceAuthorizationService.CurrentPermissionIdentity()
+        _loadPermissionIdentity = VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity()
         _snapshot = New SilaWorkspaceDynamicRibbonSnapshot With {
             .State = SilaWorkspaceDynamicRibbonLoadState.Loading,
             .RequestVersion = version
@@ -84,7 +84,7 @@ Public NotInheritable Class SilaWorkspaceDynamicRibbonManager
     Public Function IsCurrent(version As Integer) As Boolean
         Return Not _disposed AndAlso version = Threading.Volatile.Read(_requestVersion) AndAlso
             String.Equals(_loadSessionKey, VelratoSessionContext.Current.CacheKey, StringComparison.Ordinal) AndAlso
-            String.Equals(_loadPermissionIdentity, SilaWorkspaceAuthorizationService.CurrentPermissionIdentity(), StringComparison.Ordinal)
+            String.Equals(_loadPermissionIdentity, VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity(), StringComparison.Ordinal)
     End Function
 
     Public Function CommitProjection(version As Integer, projection As VelratoWorkspaceDocumentRibbonProjectionSnapshot, commitAction As Action) As Boolean
@@ -348,7 +348,7 @@ Public NotInheritable Class SilaWorkspaceRibbonVisibilityPolicy
                 ribbon.SelectedPage = selectedPage
             Else
                 ' Runs when the earlier page became hidden or selection is not being preserved.
-                SilaWorkspaceRibbonPageSelectionPolicy.EnsureValidSelection(ribbon)
+                VelratoWorkspaceRibbonPageSelectionPolicy.EnsureValidSelection(ribbon)
             End If
             ' Runs after reconciliation, so any group or page reported here is visible without a
             ' command. This only writes traces; it changes no visibility.
@@ -488,7 +488,7 @@ Public NotInheritable Class SilaWorkspaceShortcutDefinition
         Get
             ' An SVG image takes precedence over a raster image and is rendered at 44 by 44 on
             ' every read. The raster image is used only when no image is held yet.
-            If SvgImage IsNot Nothing Then _tileImage = SilaWorkspaceThemeHelper.RenderSvgIcon(SvgImage, New System.Drawing.Size(44, 44))
+            If SvgImage IsNot Nothing Then _tileImage = VelratoWorkspaceThemeHelper.RenderSvgIcon(SvgImage, New System.Drawing.Size(44, 44))
             If _tileImage Is Nothing AndAlso RasterImage IsNot Nothing Then _tileImage = RasterImage
             Return _tileImage
         End Get

@@ -291,7 +291,7 @@ Public NotInheritable Class SilaWorkspaceSystemStatusProvider
 
         Try
             cancellationToken.ThrowIfCancellationRequested()
-            Dim rows = Await SilaReadOnlyDataLoader.ExecuteDataTableAsync(
+            Dim rows = Await VelratoReadOnlyDataLoader.ExecuteDataTableAsync(
                 "SELECT CONVERT(nvarchar(10),CAST(EventDate AS date),120) AS Argument, CAST(COUNT_BIG(*) AS decimal(18,0)) AS MetricValue " &
                 "FROM TblUserHitory WHERE UserNo=" & userNo.ToString(CultureInfo.InvariantCulture) &
                 " AND CAST(EventDate AS date)>=DATEADD(day,-6,CAST(GETDATE() AS date)) " &
@@ -316,7 +316,7 @@ Public NotInheritable Class SilaWorkspaceSystemStatusProvider
         Try
             cancellationToken.ThrowIfCancellationRequested()
             ' This loads the five newest entries by IDNumber, which become alerts in that order.
-            Dim activities = Await SilaReadOnlyDataLoader.ExecuteDataTableAsync(
+            Dim activities = Await VelratoReadOnlyDataLoader.ExecuteDataTableAsync(
                 "SELECT TOP (5) EventDate,EventTime,ISNULL(HarakaWasf,N'') AS HarakaWasf " &
                 "FROM TblUserHitory WHERE UserNo=" & userNo.ToString(CultureInfo.InvariantCulture) &
                 " ORDER BY IDNumber DESC",
@@ -348,7 +348,7 @@ Public NotInheritable Class SilaWorkspaceSystemStatusProvider
         ' session values are kept.
         If userName = String.Empty OrElse groupName = String.Empty Then
             Try
-                Dim userRows = Await SilaReadOnlyDataLoader.ExecuteDataTableAsync(
+                Dim userRows = Await VelratoReadOnlyDataLoader.ExecuteDataTableAsync(
                     "SELECT TOP (1) ISNULL(u.UserName,N'') AS UserName, " &
                     "ISNULL(s.GroupName,CONVERT(nvarchar(50),u.GroupNo)) AS GroupName " &
                     "FROM TblUser u LEFT JOIN TblSecurity s ON s.GroupNo=u.GroupNo WHERE u.UserNo=" & userNo.ToString(CultureInfo.InvariantCulture),
@@ -393,7 +393,7 @@ Public NotInheritable Class SilaWorkspaceSystemStatusProvider
             .AlertsTitle = "تنبيهات النظام والنشاط الأخير",
             .DetailTitle = "الميزات المفعّلة في الاشتراك",
             .ChartKind = VelratoWorkspaceModuleChartKind.Bar,
-            .AccentColor = SilaWorkspaceThemeHelper.PrimaryColor,
+            .AccentColor = VelratoWorkspaceThemeHelper.PrimaryColor,
             .EmptyMessage = "لا توجد تفاصيل إضافية متاحة لهذه الجلسة.",
             .Capabilities = New SilaWorkspaceDashboardCapabilities() With {
                 .SupportsDateRange = False,
@@ -412,7 +412,7 @@ Public NotInheritable Class SilaWorkspaceSystemStatusProvider
         AddTextMetric(snapshot, "CurrentUser", "المستخدم والمجموعة", currentUser)
         AddTextMetric(snapshot, "CurrentCompany", "الشركة الحالية", ResolveCompanyName())
         AddTextMetric(snapshot, "SystemVersion", "إصدار النظام", (If(TelvaBexVersion, String.Empty)).Trim())
-        AddTextMetric(snapshot, "AutoBackupStatus", "النسخ التلقائي", If(SilaBackupFolderService.IsAutomaticBackupDisabled(), "متوقف", "مفعّل"))
+        AddTextMetric(snapshot, "AutoBackupStatus", "النسخ التلقائي", If(VelratoBackupFolderService.IsAutomaticBackupDisabled(), "متوقف", "مفعّل"))
         snapshot.DetailRows = CreateLicensedModuleRows(decision)
 
         SetDetailColumns(snapshot, {

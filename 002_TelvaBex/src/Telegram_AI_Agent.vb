@@ -31,7 +31,7 @@ Public NotInheritable Class VelratoTelegramInlinePicker
                 End If
                 Dim callbackData = "pick|" & safeSessionId & "|" & safeEntityType & "|" & optionItem.EntityId.ToString()
                 If ValidateCallbackData(callbackData, logContext, "pick") Then
-                    rows.Add(New InlineKeyboardButton() {InlineKeyboardButton.WithCallbackData(VelratoResultFormatter.NormalizeOutgoingText(label, logContext), callbackData)})
+                    rows.Add(New InlineKeyboardButton() {InlineKeyboardButton.WithCallbackData(SilaResultFormatter.NormalizeOutgoingText(label, logContext), callbackData)})
                 End If
             End If
         Next
@@ -54,7 +54,7 @@ Public NotInheritable Class VelratoTelegramInlinePicker
 
         Dim buttonLabel = If(label, "").Trim()
         Try
-            buttonLabel = VelratoResultFormatter.NormalizeOutgoingText(buttonLabel, logContext)
+            buttonLabel = SilaResultFormatter.NormalizeOutgoingText(buttonLabel, logContext)
         Catch ex As Exception
         End Try
         If String.IsNullOrWhiteSpace(buttonLabel) Then buttonLabel = "..."
@@ -72,13 +72,13 @@ Public NotInheritable Class VelratoTelegramInlinePicker
     Private Shared Function BuildSafePurposeForLog(value As String, Optional logContext As SilaAiLogContext = Nothing) As String
         Dim purpose = If(value, "").Trim()
         Try
-            purpose = VelratoResultFormatter.NormalizeOutgoingText(purpose, logContext).Trim()
+            purpose = SilaResultFormatter.NormalizeOutgoingText(purpose, logContext).Trim()
         Catch ex As Exception
             Return "callback_button"
         End Try
 
         If purpose = "" Then Return "callback_button"
-        If VelratoResultFormatter.DetectMojibakeArabic(purpose) Then Return "callback_button"
+        If SilaResultFormatter.DetectMojibakeArabic(purpose) Then Return "callback_button"
 
         purpose = purpose.Replace(vbCr, " ").Replace(vbLf, " ").Trim()
         If purpose.Length > 48 Then purpose = purpose.Substring(0, 48).Trim()
@@ -125,8 +125,8 @@ Public NotInheritable Class VelratoTelegramInlinePicker
 
     Private Shared Function TryBuildAccountParentDisplayLabel(optionItem As VelratoSuggestionOption, logContext As SilaAiLogContext) As String
         Try
-            Dim softDeletePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblTree", "t", "Del")
-            Dim table = VelratoSqlExecutor.ExecuteLookup(
+            Dim softDeletePredicate = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblTree", "t", "Del")
+            Dim table = SilaSqlExecutor.ExecuteLookup(
                 "SELECT TOP 1" & vbCrLf &
                 "  ISNULL(t.TreeNum, N'') AS TreeNum," & vbCrLf &
                 "  ISNULL(t.TreeName, N'') AS TreeName," & vbCrLf &
@@ -238,7 +238,7 @@ Public NotInheritable Class VelratoTelegramResponseBuilder
 
         response.RequestId = If(result.RequestId, "")
         response.ReplyMarkup = result.ReplyMarkup
-        response.Text = VelratoResultFormatter.NormalizeOutgoingText(If(result.MessageText, ""), Nothing)
+        response.Text = SilaResultFormatter.NormalizeOutgoingText(If(result.MessageText, ""), Nothing)
         response.InputTokens = result.InputTokens
         response.OutputTokens = result.OutputTokens
         response.CachedTokens = result.CachedTokens
@@ -252,7 +252,7 @@ Public NotInheritable Class VelratoTelegramResponseBuilder
 
         If Not String.IsNullOrWhiteSpace(result.DocumentPath) Then
             response.DocumentPath = result.DocumentPath
-            response.DocumentCaption = VelratoResultFormatter.CleanTelegramReportCaption(If(result.DocumentCaption, result.MessageText))
+            response.DocumentCaption = SilaResultFormatter.CleanTelegramReportCaption(If(result.DocumentCaption, result.MessageText))
             response.DocumentFileName = If(result.DocumentFileName, "")
             response.DocumentMimeType = If(result.DocumentMimeType, "application/pdf")
         End If
@@ -262,7 +262,7 @@ Public NotInheritable Class VelratoTelegramResponseBuilder
                 If document IsNot Nothing Then
                     response.Documents.Add(New SilaTelegramDocumentAttachment() With {
                         .DocumentPath = If(document.DocumentPath, ""),
-                        .DocumentCaption = VelratoResultFormatter.CleanTelegramReportCaption(If(document.DocumentCaption, result.MessageText)),
+                        .DocumentCaption = SilaResultFormatter.CleanTelegramReportCaption(If(document.DocumentCaption, result.MessageText)),
                         .DocumentFileName = If(document.DocumentFileName, ""),
                         .DocumentMimeType = If(document.DocumentMimeType, "application/pdf"),
                         .NativeVelratoReport = document.NativeVelratoReport

@@ -293,11 +293,11 @@ Public Module TelvaBexAlertCenterService
             Case DomainInventory
                 Return HasAnyPermission("BarItem", "BarItemHaraka", "BarMakhzonHaraka", "BarItemMelsavel")
             Case DomainWorkOrders
-                Return SilaModuleAccessService.ScopeAvailable(DomainWorkOrders) AndAlso HasTable("TblGarmetraAmal") AndAlso HasAnyPermission("BarGarmetraAmal", "BarGarmetraAmalHaraka")
+                Return VelratoModuleAccessService.ScopeAvailable(DomainWorkOrders) AndAlso HasTable("TblGarmetraAmal") AndAlso HasAnyPermission("BarGarmetraAmal", "BarGarmetraAmalHaraka")
             Case DomainShifts
-                Return SilaModuleAccessService.ScopeAvailable(DomainShifts) AndAlso HasAnyPermission("BarShiftAnalysis", "BarShiftArchive")
+                Return VelratoModuleAccessService.ScopeAvailable(DomainShifts) AndAlso HasAnyPermission("BarShiftAnalysis", "BarShiftArchive")
             Case DomainRooms
-                Return SilaModuleAccessService.ScopeAvailable(DomainRooms) AndAlso HasAnyPermission("BarRoomHaraka", "BarFatoraHajez", "BarFatoraPay")
+                Return VelratoModuleAccessService.ScopeAvailable(DomainRooms) AndAlso HasAnyPermission("BarRoomHaraka", "BarFatoraHajez", "BarFatoraPay")
             Case DomainSync
                 Return SilaWebAvailability.IsAvailable AndAlso HasAnyPermission("BarWebSyncCenter", "BarSecurity")
             Case Else
@@ -539,7 +539,7 @@ Public Module TelvaBexAlertCenterService
     End Function
 
     Private Sub AddPersonalReminderAlerts(alerts As DataTable, dueLimit As Date)
-        Dim userNo As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim userNo As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         Dim items As List(Of VelratoReminderItem) = SilaReminderService.LoadPendingForCenter(TelvaBexModule.OBJ.SQLconn.ConnectionString, userNo, dueLimit)
         ' A failed snooze lookup returns an empty set, so items then show only their own New or
         ' Overdue status.
@@ -605,7 +605,7 @@ Public Module TelvaBexAlertCenterService
         Try
             If Not HasTable("TblReminder") OrElse Not HasColumn("TblReminder", "RecipientDoneAt") Then Return
 
-            Dim dt As DataTable = SilaReadOnlyDataLoader.ExecuteDataTable("SELECT TOP 300" & vbLf &
+            Dim dt As DataTable = VelratoReadOnlyDataLoader.ExecuteDataTable("SELECT TOP 300" & vbLf &
                 " CONVERT(bigint,r.ReminderID) AS PersonalReminderID," & vbLf &
                 " N'Notification' AS AlertKind, N'Reminders' AS DomainKey, N'StoredReminder' AS CategoryKey, 1 AS Severity," & vbLf &
                 " ISNULL(r.Title,N'') AS Title," & vbLf &
@@ -1351,7 +1351,7 @@ Public Module TelvaBexAlertCenterService
         Try
             ' A failing query is swallowed, so one broken query loses only its own rows and the
             ' rest of the load continues.
-            Dim dt As DataTable = SilaReadOnlyDataLoader.ExecuteDataTable(sql, 45)
+            Dim dt As DataTable = VelratoReadOnlyDataLoader.ExecuteDataTable(sql, 45)
             For Each dr As DataRow In dt.Rows
                 ImportAlertRow(alerts, dr)
             Next
@@ -1546,7 +1546,7 @@ Public Module TelvaBexAlertCenterService
             allowedFormTypes = New HashSet(Of Integer)(formTypes)
         End If
         Try
-            Dim dt As DataTable = SilaReadOnlyDataLoader.GetCachedDataTable("AlertCenter.Sheets", "SELECT SheetID, DocumentType, TblNoName FROM TblSheet WHERE ISNULL(Del,0)<>1", 30)
+            Dim dt As DataTable = VelratoReadOnlyDataLoader.GetCachedDataTable("AlertCenter.Sheets", "SELECT SheetID, DocumentType, TblNoName FROM TblSheet WHERE ISNULL(Del,0)<>1", 30)
             For Each dr As DataRow In dt.Rows
                 Dim sheetId As Integer = SafeInt(dr, "SheetID")
                 Dim documentType As Integer = SafeInt(dr, "DocumentType")
@@ -1657,7 +1657,7 @@ Public Module TelvaBexAlertCenterService
     End Function
 
     Private Function DocumentOwnerScopeCondition(aliasName As String, Optional includeReservation As Boolean = False) As String
-        Return OwnerOnlyScopeCondition(aliasName, includeReservation) & SilaBranchScope.DocumentCondition(aliasName & ".BranchID")
+        Return OwnerOnlyScopeCondition(aliasName, includeReservation) & VelratoBranchScope.DocumentCondition(aliasName & ".BranchID")
     End Function
 
     ' يضيف الحجوزات في الفواتير (الحجز من أي مستخدم مسموح به).
@@ -1697,7 +1697,7 @@ Public Module TelvaBexAlertCenterService
     Private Function HasPermission(permissionName As String) As Boolean
         ' A blank name is not gated.
         If String.IsNullOrWhiteSpace(permissionName) Then Return True
-        If Not SilaModuleAccessService.PermissionAvailable(permissionName) Then
+        If Not VelratoModuleAccessService.PermissionAvailable(permissionName) Then
             Return False
         End If
         If CurrentUserNo() = 0 Then Return True
@@ -1732,7 +1732,7 @@ Public Module TelvaBexAlertCenterService
         Dim groupNo As Integer = CurrentGroupNo()
         If groupNo <= 0 OrElse Not HasTable("TblGroupAndSheet") Then Return AssignedSheetIds
         Try
-            Dim dt As DataTable = SilaReadOnlyDataLoader.GetCachedDataTable("AlertCenter.GroupSheets." & groupNo.ToString(CultureInfo.InvariantCulture), "SELECT DISTINCT SheetID FROM TblGroupAndSheet WHERE GroupNo=" & groupNo.ToString(CultureInfo.InvariantCulture) & " AND ISNULL(SheetID,0)>0", 30)
+            Dim dt As DataTable = VelratoReadOnlyDataLoader.GetCachedDataTable("AlertCenter.GroupSheets." & groupNo.ToString(CultureInfo.InvariantCulture), "SELECT DISTINCT SheetID FROM TblGroupAndSheet WHERE GroupNo=" & groupNo.ToString(CultureInfo.InvariantCulture) & " AND ISNULL(SheetID,0)>0", 30)
             For Each dr As DataRow In dt.Rows
                 Dim sheetId As Integer = SafeInt(dr, "SheetID")
                 If sheetId > 0 Then AssignedSheetIds.Add(sheetId)
@@ -1761,7 +1761,7 @@ Public Module TelvaBexAlertCenterService
         Dim webTableNames As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         Dim webColumnNames As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         Try
-            Dim dt As DataTable = SilaReadOnlyDataLoader.GetCachedDataTable("AlertCenter.SchemaPrefill",
+            Dim dt As DataTable = VelratoReadOnlyDataLoader.GetCachedDataTable("AlertCenter.SchemaPrefill",
                 "SELECT N'T' AS ProbeKind, TABLE_SCHEMA AS ProbeSchema, TABLE_NAME AS ProbeName, N'' AS ProbeDetail" &
                 " FROM INFORMATION_SCHEMA.TABLES" &
                 " WHERE TABLE_NAME IN (N'TblGarmetraAmal',N'TblEsal',N'TblFatora',N'TblFatoraHaraka',N'TblFinancialTxn',N'TblGroupAndSheet',N'TblItem',N'TblQaid',N'TblQaidNo',N'TblReminder',N'TblSheet',N'TblSlahiaDate',N'TblStore',N'TblStoreItem',N'TblTreeCost',N'TblUser')" &
@@ -1853,7 +1853,7 @@ Public Module TelvaBexAlertCenterService
         If TableCache.ContainsKey(cacheKey) Then Return TableCache(cacheKey)
         Dim objectExists As Boolean = False
         Try
-            objectExists = SafeObjectDecimal(SilaReadOnlyDataLoader.GetCachedScalar("AlertCenter.Object." & qualifiedName, "SELECT CASE WHEN OBJECT_ID(N'" & SqlText(qualifiedName) & "') IS NULL THEN 0 ELSE 1 END", 30)) > 0D
+            objectExists = SafeObjectDecimal(VelratoReadOnlyDataLoader.GetCachedScalar("AlertCenter.Object." & qualifiedName, "SELECT CASE WHEN OBJECT_ID(N'" & SqlText(qualifiedName) & "') IS NULL THEN 0 ELSE 1 END", 30)) > 0D
         Catch
             objectExists = False
         End Try
@@ -1867,7 +1867,7 @@ Public Module TelvaBexAlertCenterService
         If ColumnCache.ContainsKey(cacheKey) Then Return ColumnCache(cacheKey)
         Dim columnExists As Boolean = False
         Try
-            columnExists = SafeObjectDecimal(SilaReadOnlyDataLoader.GetCachedScalar("AlertCenter.SchemaColumn." & qualifiedTable & "." & columnName, "SELECT CASE WHEN COL_LENGTH(N'" & SqlText(qualifiedTable) & "',N'" & SqlText(columnName) & "') IS NULL THEN 0 ELSE 1 END", 30)) > 0D
+            columnExists = SafeObjectDecimal(VelratoReadOnlyDataLoader.GetCachedScalar("AlertCenter.SchemaColumn." & qualifiedTable & "." & columnName, "SELECT CASE WHEN COL_LENGTH(N'" & SqlText(qualifiedTable) & "',N'" & SqlText(columnName) & "') IS NULL THEN 0 ELSE 1 END", 30)) > 0D
         Catch
             columnExists = False
         End Try
@@ -1884,7 +1884,7 @@ Public Module TelvaBexAlertCenterService
         Dim exists As Boolean = False
         Try
             ' Matches on TABLE_NAME alone, so a table of that name in any schema counts.
-            exists = SafeObjectDecimal(SilaReadOnlyDataLoader.GetCachedScalar("AlertCenter.Table." & key, "SELECT COUNT(*) FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_NAME=N'" & SqlText(key) & "'", 30)) > 0D
+            exists = SafeObjectDecimal(VelratoReadOnlyDataLoader.GetCachedScalar("AlertCenter.Table." & key, "SELECT COUNT(*) FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_NAME=N'" & SqlText(key) & "'", 30)) > 0D
         Catch
             exists = False
         End Try
@@ -1899,7 +1899,7 @@ Public Module TelvaBexAlertCenterService
         If ColumnCache.ContainsKey(key) Then Return ColumnCache(key)
         Dim exists As Boolean = False
         Try
-            exists = SafeObjectDecimal(SilaReadOnlyDataLoader.GetCachedScalar("AlertCenter.Column." & key, "SELECT COUNT(*) FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME=N'" & SqlText(tableName) & "' AND COLUMN_NAME=N'" & SqlText(columnName) & "'", 30)) > 0D
+            exists = SafeObjectDecimal(VelratoReadOnlyDataLoader.GetCachedScalar("AlertCenter.Column." & key, "SELECT COUNT(*) FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME=N'" & SqlText(tableName) & "' AND COLUMN_NAME=N'" & SqlText(columnName) & "'", 30)) > 0D
         Catch
             exists = False
         End Try

@@ -25,10 +25,10 @@ Public NotInheritable Class SilaInvoicePrintAccountBalance
     ''' </summary>
     Private Shared Function Capture(ByVal source As String, ByVal currency As Long, ByVal baseCurrency As Long) As ReadSnapshot
         If OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing OrElse Not SameCompany(source, OBJ.SQLconn.ConnectionString) Then Return Nothing
-        Dim actor = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim actor = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         If actor < 0 OrElse baseCurrency <> CLng(OBJ.ToDec(SysCurrID)) OrElse SilaDocumentClassification.IsRestrictedSession() Then Return Nothing
         ' Currency rights are needed only when the requested currency is not the base currency.
-        If currency <> baseCurrency AndAlso Not SilaModuleAccessService.ScopeAvailable("Currency") Then Return Nothing
+        If currency <> baseCurrency AndAlso Not VelratoModuleAccessService.ScopeAvailable("Currency") Then Return Nothing
         Dim generation = SilaPermissionEvaluator.GenerationForReader(source, actor)
         ' The generation is read before RevalidateLive and compared again in StillCurrent. If the
         ' generation changes across the revalidation, Capture returns Nothing.
@@ -36,16 +36,16 @@ Public NotInheritable Class SilaInvoicePrintAccountBalance
         Dim predicate = SilaPermissionEvaluator.ResourceScopePredicate("accounting.balances", "Access")
         ' Invalidate runs before every DocumentCondition call, here and in StillCurrent. Both
         ' conditions are therefore taken under the same step and compared like for like.
-        SilaBranchScope.Invalidate()
+        VelratoBranchScope.Invalidate()
         Dim snapshot = New ReadSnapshot() With {
             .Source = source,
             .Actor = actor,
             .Predicate = predicate,
             .Generation = generation,
-            .ScopeIdentity = SilaWorkspaceAuthorizationService.CurrentScopeIdentity(),
+            .ScopeIdentity = VelratoWorkspaceAuthorizationService.CurrentScopeIdentity(),
             .SessionKey = CurrentSessionKey(),
             .Branch = CLng(OBJ.ToDec(CurrentBranchID)),
-            .BranchCondition = SilaBranchScope.DocumentCondition("q.BranchID"),
+            .BranchCondition = VelratoBranchScope.DocumentCondition("q.BranchID"),
             .BaseCurrency = baseCurrency}
         ' The snapshot is checked once it is built. A change that happens while the fields are
         ' gathered discards it.
@@ -55,11 +55,11 @@ Public NotInheritable Class SilaInvoicePrintAccountBalance
     Private Shared Function StillCurrent(ByVal snapshot As ReadSnapshot, ByVal currency As Long) As Boolean
         ' Ordinal comparison, so identities that differ only in case or culture count as
         ' different.
-        If snapshot Is Nothing OrElse OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing OrElse Not SameCompany(snapshot.Source, OBJ.SQLconn.ConnectionString) OrElse snapshot.Actor <> SilaWorkspaceAuthorizationService.CurrentUserNumber() OrElse snapshot.Branch <> CLng(OBJ.ToDec(CurrentBranchID)) OrElse snapshot.BaseCurrency <> CLng(OBJ.ToDec(SysCurrID)) OrElse Not String.Equals(snapshot.ScopeIdentity, SilaWorkspaceAuthorizationService.CurrentScopeIdentity(), StringComparison.Ordinal) OrElse Not String.Equals(snapshot.SessionKey, CurrentSessionKey(), StringComparison.Ordinal) OrElse SilaDocumentClassification.IsRestrictedSession() Then Return False
-        If currency <> snapshot.BaseCurrency AndAlso Not SilaModuleAccessService.ScopeAvailable("Currency") Then Return False
+        If snapshot Is Nothing OrElse OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing OrElse Not SameCompany(snapshot.Source, OBJ.SQLconn.ConnectionString) OrElse snapshot.Actor <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() OrElse snapshot.Branch <> CLng(OBJ.ToDec(CurrentBranchID)) OrElse snapshot.BaseCurrency <> CLng(OBJ.ToDec(SysCurrID)) OrElse Not String.Equals(snapshot.ScopeIdentity, VelratoWorkspaceAuthorizationService.CurrentScopeIdentity(), StringComparison.Ordinal) OrElse Not String.Equals(snapshot.SessionKey, CurrentSessionKey(), StringComparison.Ordinal) OrElse SilaDocumentClassification.IsRestrictedSession() Then Return False
+        If currency <> snapshot.BaseCurrency AndAlso Not VelratoModuleAccessService.ScopeAvailable("Currency") Then Return False
         If snapshot.Generation <> SilaPermissionEvaluator.GenerationForReader(snapshot.Source, snapshot.Actor) Then Return False
-        SilaBranchScope.Invalidate()
-        Return String.Equals(snapshot.BranchCondition, SilaBranchScope.DocumentCondition("q.BranchID"), StringComparison.Ordinal)
+        VelratoBranchScope.Invalidate()
+        Return String.Equals(snapshot.BranchCondition, VelratoBranchScope.DocumentCondition("q.BranchID"), StringComparison.Ordinal)
     End Function
 
     ''' <summary>
@@ -131,7 +131,7 @@ Public NotInheritable Class SilaInvoicePrintAccountBalance
             ' during the read discards the value.
             Return If(StillCurrent(snapshot, currencyID), result, Nothing)
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "Invoice.PrintAccountBalance", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "Invoice.PrintAccountBalance", "", Nothing)
             Return Nothing
         End Try
     End Function

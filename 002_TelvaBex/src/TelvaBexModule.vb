@@ -47,20 +47,20 @@ Module TelvaBexModule
         Get
             ' These properties hold no state of their own; they read and write
             ' VelratoExecutionUserContext.Current.
-            Return VelratoExecutionUserContext.Current.CurrentBranchID
+            Return SilaExecutionUserContext.Current.CurrentBranchID
         End Get
         Set(value As Long)
-            VelratoExecutionUserContext.Current.CurrentBranchID = value
+            SilaExecutionUserContext.Current.CurrentBranchID = value
         End Set
     End Property
 
     Public Property CurrentBranchName As String
         Get
-            Return VelratoExecutionUserContext.Current.CurrentBranchName
+            Return SilaExecutionUserContext.Current.CurrentBranchName
         End Get
         Set(value As String)
             ' Nothing is stored as an empty string.
-            VelratoExecutionUserContext.Current.CurrentBranchName = If(value, "")
+            SilaExecutionUserContext.Current.CurrentBranchName = If(value, "")
         End Set
     End Property
 
@@ -135,7 +135,7 @@ Module TelvaBexModule
                         connection.Open()
                         Using transaction As SqlTransaction = connection.BeginTransaction(IsolationLevel.ReadCommitted)
                             Try
-                                VelratoInventoryAtomicOperations.RefreshAccount(treeID, connection, transaction)
+                                SilaInventoryAtomicOperations.RefreshAccount(treeID, connection, transaction)
                                 transaction.Commit()
                             Catch ex As SqlException When ex.Number = 51000
                                 transaction.Rollback()
@@ -212,7 +212,7 @@ Module TelvaBexModule
                                         ' of the batch continues. Any other error is rethrown,
                                         ' which aborts the batch and leaves the transaction
                                         ' uncommitted.
-                                        batch.Append("BEGIN TRY " + VelratoInventoryAtomicOperations.RefreshAccountSql("@a" & index, False, False) + " END TRY BEGIN CATCH IF ERROR_NUMBER()<>51000 THROW; END CATCH; ")
+                                        batch.Append("BEGIN TRY " + SilaInventoryAtomicOperations.RefreshAccountSql("@a" & index, False, False) + " END TRY BEGIN CATCH IF ERROR_NUMBER()<>51000 THROW; END CATCH; ")
                                         ' Parameter names run @a0, @a1 and so on, in the same
                                         ' order as the sorted set, so each RefreshAccountSql
                                         ' fragment binds to its own account.
@@ -360,20 +360,20 @@ Module TelvaBexModule
                                       transaction As SqlTransaction)
         ' Runs inside the caller's connection and transaction with no commit and no retry; the
         ' caller owns both.
-        VelratoInventoryAtomicOperations.RefreshJournal(qaidID, connection, transaction)
+        SilaInventoryAtomicOperations.RefreshJournal(qaidID, connection, transaction)
     End Sub
 
     Public Sub RecalculateTreeBalanceInTransaction(treeID As Long,
                                                    connection As SqlConnection,
                                                    transaction As SqlTransaction)
-        VelratoInventoryAtomicOperations.RefreshAccount(treeID, connection, transaction)
+        SilaInventoryAtomicOperations.RefreshAccount(treeID, connection, transaction)
     End Sub
 
     Public Sub RefreshInventoryItemInTransaction(itemID As Long,
                                                  storeID As Long,
                                                  connection As SqlConnection,
                                                  transaction As SqlTransaction)
-        VelratoInventoryAtomicOperations.RefreshStock(itemID, storeID, connection, transaction, True)
+        SilaInventoryAtomicOperations.RefreshStock(itemID, storeID, connection, transaction, True)
     End Sub
 
     Friend Sub SetTreeMelsavelByQaid_Core(_QaidID As Long,
@@ -603,55 +603,55 @@ Module TelvaBexModule
 
     Public Property UserDt As DataTable
         Get
-            Return VelratoExecutionUserContext.Current.UserDt
+            Return SilaExecutionUserContext.Current.UserDt
         End Get
         Set(value As DataTable)
-            VelratoExecutionUserContext.Current.UserDt = value
+            SilaExecutionUserContext.Current.UserDt = value
         End Set
     End Property
 
     Public Property UserDr As DataRow
         Get
-            Return VelratoExecutionUserContext.Current.UserDr
+            Return SilaExecutionUserContext.Current.UserDr
         End Get
         Set(value As DataRow)
-            VelratoExecutionUserContext.Current.UserDr = value
+            SilaExecutionUserContext.Current.UserDr = value
         End Set
     End Property
 
     Public Property ProgDt As DataTable
         Get
-            Return VelratoExecutionUserContext.Current.ProgDt
+            Return SilaExecutionUserContext.Current.ProgDt
         End Get
         Set(value As DataTable)
-            VelratoExecutionUserContext.Current.ProgDt = value
+            SilaExecutionUserContext.Current.ProgDt = value
         End Set
     End Property
 
     Public Property ProgDr As DataRow
         Get
-            Return VelratoExecutionUserContext.Current.ProgDr
+            Return SilaExecutionUserContext.Current.ProgDr
         End Get
         Set(value As DataRow)
-            VelratoExecutionUserContext.Current.ProgDr = value
+            SilaExecutionUserContext.Current.ProgDr = value
         End Set
     End Property
 
     Public Property User As String
         Get
-            Return VelratoExecutionUserContext.Current.User
+            Return SilaExecutionUserContext.Current.User
         End Get
         Set(value As String)
-            VelratoExecutionUserContext.Current.User = value
+            SilaExecutionUserContext.Current.User = value
         End Set
     End Property
 
     Public Property UserCaption As String
         Get
-            Return VelratoExecutionUserContext.Current.UserCaption
+            Return SilaExecutionUserContext.Current.UserCaption
         End Get
         Set(value As String)
-            VelratoExecutionUserContext.Current.UserCaption = value
+            SilaExecutionUserContext.Current.UserCaption = value
         End Set
     End Property
 
@@ -659,7 +659,7 @@ Module TelvaBexModule
                               DocumentID As Long,
                               HarakaType As String,
                               HarakaWasf As String)
-        If Not VelratoReferenceMode.Active Then
+        If Not SilaReferenceMode.Active Then
             Dim historyOBJ As New VelratoDataAccess
             historyOBJ.SQLconn.ConnectionString = OBJ.SQLconn.ConnectionString
 
@@ -726,7 +726,7 @@ Module TelvaBexModule
     ''' Captures history data on the UI thread and persists it through batched inserts.
     ''' </summary>
     Public Sub SetUserHistoryBatch(entries As IEnumerable(Of VelratoUserHistoryBatchEntry))
-        If VelratoReferenceMode.Active OrElse entries Is Nothing Then Return
+        If SilaReferenceMode.Active OrElse entries Is Nothing Then Return
 
         ' Null entries are dropped and the rest are copied to an array before Task.Run, so the
         ' caller's sequence is enumerated once on the calling thread.
@@ -757,7 +757,7 @@ Module TelvaBexModule
         ' The function takes the account ID, so the restricted source is already scoped to one
         ' account; the caller's TreeID filter still applies. InvariantCulture keeps the ID free of
         ' group separators.
-        If Not VelratoDocumentClassification.IsRestrictedSession Then Return "TblQaid"
+        If Not SilaDocumentClassification.IsRestrictedSession Then Return "TblQaid"
         Return "dbo.fnVelratoClassifiedCurrencyAmounts(" & treeID.ToString(Globalization.CultureInfo.InvariantCulture) & ")"
     End Function
 
@@ -1134,8 +1134,8 @@ Module TelvaBexModule
         ' Receipt-related costs are included only when the CostAsSarShra setting is nonzero.
         Dim includeReceiptCosts = Not ProgDr Is Nothing AndAlso OBJ.ToDec(ProgDr("CostAsSarShra")) <> 0
 
-        Dim result As VelratoItemCostCalculationResult = _
-            VelratoItemCostService.Calculate(connectionString, itemId, includeReceiptCosts)
+        Dim result As SilaItemCostCalculationResult = _
+            SilaItemCostService.Calculate(connectionString, itemId, includeReceiptCosts)
 
         ' A failed calculation throws instead of returning a number.
         If Not result.Success Then
@@ -1159,7 +1159,7 @@ Module TelvaBexModule
                 Using transaction As SqlClient.SqlTransaction = _
                     _OBJ.BeginTransaction(IsolationLevel.ReadCommitted)
 
-                    VelratoReceiptEntryService.RecalculateCurrencyCost(
+                    SilaReceiptEntryService.RecalculateCurrencyCost(
                         _OBJ,
                         transaction,
                         CurrId,

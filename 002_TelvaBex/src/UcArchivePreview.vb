@@ -311,7 +311,7 @@ Public Class UcArchivePreview
             If version <> previewVersion OrElse IsDisposed Then Return
             ' The limit is 52428800 bytes, which is 50 × 1024 × 1024 (50 MB). Audio files are
             ' exempt from this size limit.
-            If Not SilaArchiveAudioPlayer.Supports(localPath) AndAlso New FileInfo(localPath).Length > 52428800 Then Throw New ArchivePreviewLimitException(SizeLimitMessage)
+            If Not VelratoArchiveAudioPlayer.Supports(localPath) AndAlso New FileInfo(localPath).Length > 52428800 Then Throw New ArchivePreviewLimitException(SizeLimitMessage)
             Dim extension = IO.Path.GetExtension(localPath).ToLowerInvariant
             Select Case extension
                 Case ".wav", ".mp3", ".m4a"
@@ -367,7 +367,7 @@ Public Class UcArchivePreview
             Dim limitException = TryCast(ex, ArchivePreviewLimitException)
             ' Limit refusals show their own message. Any other exception goes through
             ' SilaFailureDiagnostics.
-            EmptyPreview.Text = If(limitException Is Nothing, SilaFailureDiagnostics.CustomerFailureMessage(ex, "UcArchivePreview.ShowAsync", request.FileName & vbCrLf & ex.Message & vbCrLf & FailureHint), request.FileName & vbCrLf & limitException.Message & vbCrLf & FailureHint)
+            EmptyPreview.Text = If(limitException Is Nothing, VelratoFailureDiagnostics.CustomerFailureMessage(ex, "UcArchivePreview.ShowAsync", request.FileName & vbCrLf & ex.Message & vbCrLf & FailureHint), request.FileName & vbCrLf & limitException.Message & vbCrLf & FailureHint)
         Finally
             previewGate.Release()
         End Try

@@ -258,8 +258,8 @@ Public Class UcCrmDealBoard
     End Function
 
     Private Function StageColor(ByVal column As BoardColumn) As Color
-        If Not String.IsNullOrWhiteSpace(column.ColorKey) Then Return SilaCrmUi.CategoryColor(column.ColorKey)
-        Return SilaWorkspaceThemeHelper.PrimaryColor
+        If Not String.IsNullOrWhiteSpace(column.ColorKey) Then Return VelratoCrmUi.CategoryColor(column.ColorKey)
+        Return VelratoWorkspaceThemeHelper.PrimaryColor
     End Function
 
     Private Shared Function Money(ByVal value As Decimal) As String
@@ -270,7 +270,7 @@ Public Class UcCrmDealBoard
 
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
         Dim g = e.Graphics
-        g.Clear(SilaWorkspaceThemeHelper.ControlColor)
+        g.Clear(VelratoWorkspaceThemeHelper.ControlColor)
         g.SmoothingMode = SmoothingMode.AntiAlias
         g.TextRenderingHint = Drawing.Text.TextRenderingHint.ClearTypeGridFit
         ' AutoScrollPosition is negative when scrolled, so this shift lets all drawing use content
@@ -292,15 +292,15 @@ Public Class UcCrmDealBoard
     End Sub
 
     Private Sub DrawColumn(ByVal g As Graphics, ByVal column As BoardColumn)
-        Dim surfaceBack = SilaWorkspaceThemeHelper.WindowColor
-        Dim laneBack = SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.ControlColor, surfaceBack, 0.55F)
+        Dim surfaceBack = VelratoWorkspaceThemeHelper.WindowColor
+        Dim laneBack = VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.ControlColor, surfaceBack, 0.55F)
         Dim accent = StageColor(column)
         Dim targeted = dragging AndAlso dropColumn Is column
-        If targeted Then laneBack = SilaWorkspaceThemeHelper.Blend(laneBack, SilaWorkspaceThemeHelper.PrimaryColor, 0.1F)
+        If targeted Then laneBack = VelratoWorkspaceThemeHelper.Blend(laneBack, VelratoWorkspaceThemeHelper.PrimaryColor, 0.1F)
         Using lanePath = Rounded(column.Bounds, S(10)), laneBrush As New SolidBrush(laneBack)
             g.FillPath(laneBrush, lanePath)
             If targeted Then
-                Using hint As New Pen(SilaWorkspaceThemeHelper.PrimaryColor, S(2)) With {.DashStyle = DashStyle.Dash}
+                Using hint As New Pen(VelratoWorkspaceThemeHelper.PrimaryColor, S(2)) With {.DashStyle = DashStyle.Dash}
                     g.DrawPath(hint, lanePath)
                 End Using
             End If
@@ -314,8 +314,8 @@ Public Class UcCrmDealBoard
             End Using
             g.Clip = clip
         End Using
-        Dim textColor = SilaWorkspaceThemeHelper.GetTextColor(laneBack)
-        Dim mutedColor = SilaWorkspaceThemeHelper.GetMutedTextColor(laneBack)
+        Dim textColor = VelratoWorkspaceThemeHelper.GetTextColor(laneBack)
+        Dim mutedColor = VelratoWorkspaceThemeHelper.GetMutedTextColor(laneBack)
         If column.Folded Then
             Using badgeFont As New Font("Segoe UI", 10.5F, FontStyle.Bold)
                 Txt(g, column.Count.ToString(), badgeFont,
@@ -347,12 +347,12 @@ Public Class UcCrmDealBoard
                 Dim countWidth = Math.Max(S(24), TextRenderer.MeasureText(column.Count.ToString(), countFont).Width + S(8))
                 Dim pill = New Rectangle(titleBounds.X - S(8) - countWidth, titleBounds.Y + S(3), countWidth, S(20))
                 Using pillPath = Rounded(pill, S(10))
-                    Using pillBrush As New SolidBrush(SilaWorkspaceThemeHelper.Blend(laneBack, accent, 0.18F))
+                    Using pillBrush As New SolidBrush(VelratoWorkspaceThemeHelper.Blend(laneBack, accent, 0.18F))
                         g.FillPath(pillBrush, pillPath)
                     End Using
                 End Using
                 Txt(g, column.Count.ToString(), countFont, pill,
-                    SilaWorkspaceThemeHelper.GetAccentTextColor(SilaWorkspaceThemeHelper.Blend(laneBack, accent, 0.18F), accent),
+                    VelratoWorkspaceThemeHelper.GetAccentTextColor(VelratoWorkspaceThemeHelper.Blend(laneBack, accent, 0.18F), accent),
                     TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter)
                 Dim summary As String
                 If Not showAmounts Then
@@ -371,7 +371,7 @@ Public Class UcCrmDealBoard
             If column.Cards.Count = 0 Then
                 Dim empty = New Rectangle(column.Bounds.X + S(10), column.Bounds.Y + S(76), column.Bounds.Width - S(20), S(84))
                 Using path = Rounded(empty, S(8))
-                    Using guide As New Pen(SilaWorkspaceThemeHelper.Blend(laneBack, mutedColor, 0.45F), 1) _
+                    Using guide As New Pen(VelratoWorkspaceThemeHelper.Blend(laneBack, mutedColor, 0.45F), 1) _
                                      With {.DashStyle = DashStyle.Dash}
                         g.DrawPath(guide, path)
                     End Using
@@ -385,7 +385,7 @@ Public Class UcCrmDealBoard
                 ' OnPaint stands for it.
                 If dragging AndAlso card Is pressCard Then
                     Using placeholder = Rounded(card.Bounds, S(8))
-                        Using guide As New Pen(SilaWorkspaceThemeHelper.Blend(laneBack, mutedColor, 0.5F), 1) _
+                        Using guide As New Pen(VelratoWorkspaceThemeHelper.Blend(laneBack, mutedColor, 0.5F), 1) _
                                          With {.DashStyle = DashStyle.Dash}
                             g.DrawPath(guide, placeholder)
                         End Using
@@ -401,7 +401,7 @@ Public Class UcCrmDealBoard
                                 ByVal surface As Color, ByVal glyph As String)
         If buttonBounds.IsEmpty Then Return
         If hoverButton = buttonBounds Then
-            Using brush As New SolidBrush(SilaWorkspaceThemeHelper.Blend(surface, glyphColor, 0.16F))
+            Using brush As New SolidBrush(VelratoWorkspaceThemeHelper.Blend(surface, glyphColor, 0.16F))
                 g.FillEllipse(brush, buttonBounds)
             End Using
         End If
@@ -423,7 +423,7 @@ Public Class UcCrmDealBoard
     Private Sub DrawCard(ByVal g As Graphics, ByVal card As BoardCard, ByVal column As BoardColumn, ByVal ghost As Boolean)
         Dim cardBounds = card.Bounds
         Dim row = card.Row
-        Dim surface = SilaWorkspaceThemeHelper.WindowColor
+        Dim surface = VelratoWorkspaceThemeHelper.WindowColor
         ' Reference comparison is enough because Bind swaps selected for the matching new row.
         Dim selectedCard = selected IsNot Nothing AndAlso Object.ReferenceEquals(selected, row)
         Dim hot = hoverCard IsNot Nothing AndAlso hoverCard Is card
@@ -434,12 +434,12 @@ Public Class UcCrmDealBoard
         End Using
         Using path = Rounded(cardBounds, S(8))
             Using body As New SolidBrush(If(ghost, Color.FromArgb(235, surface),
-                                           If(hot, SilaWorkspaceThemeHelper.Blend(surface, SilaWorkspaceThemeHelper.PrimaryColor, 0.04F), surface)))
+                                           If(hot, VelratoWorkspaceThemeHelper.Blend(surface, VelratoWorkspaceThemeHelper.PrimaryColor, 0.04F), surface)))
                 g.FillPath(body, path)
             End Using
-            Dim edge = If(selectedCard, SilaWorkspaceThemeHelper.PrimaryColor,
-                          If(hot, SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.BorderColor, SilaWorkspaceThemeHelper.PrimaryColor, 0.5F),
-                             SilaWorkspaceThemeHelper.BorderColor))
+            Dim edge = If(selectedCard, VelratoWorkspaceThemeHelper.PrimaryColor,
+                          If(hot, VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.BorderColor, VelratoWorkspaceThemeHelper.PrimaryColor, 0.5F),
+                             VelratoWorkspaceThemeHelper.BorderColor))
             Using line As New Pen(edge, If(selectedCard, S(2), 1))
                 g.DrawPath(line, path)
             End Using
@@ -447,8 +447,8 @@ Public Class UcCrmDealBoard
             ' primary color for the ghost.
             Dim tagColor = If(row.Table.Columns.Contains("TagColor") AndAlso Not IsDBNull(row("TagColor")) AndAlso
                                Convert.ToString(row("TagColor")) <> "",
-                               SilaCrmUi.CategoryColor(Convert.ToString(row("TagColor"))),
-                             If(column Is Nothing, SilaWorkspaceThemeHelper.PrimaryColor, StageColor(column)))
+                               VelratoCrmUi.CategoryColor(Convert.ToString(row("TagColor"))),
+                             If(column Is Nothing, VelratoWorkspaceThemeHelper.PrimaryColor, StageColor(column)))
             ' نحصر شريط اللون في الحافة نفسها حتى لا يعكس الزوايا.
             Dim clip = g.Clip
             g.SetClip(path, CombineMode.Intersect)
@@ -457,8 +457,8 @@ Public Class UcCrmDealBoard
             End Using
             g.Clip = clip
         End Using
-        Dim titleColor = SilaWorkspaceThemeHelper.GetTextColor(surface)
-        Dim metaColor = SilaWorkspaceThemeHelper.GetMutedTextColor(surface)
+        Dim titleColor = VelratoWorkspaceThemeHelper.GetTextColor(surface)
+        Dim metaColor = VelratoWorkspaceThemeHelper.GetMutedTextColor(surface)
         Dim inner = New Rectangle(cardBounds.X + S(12), cardBounds.Y + S(8), cardBounds.Width - S(26), cardBounds.Height - S(16))
         Dim flags = TextFormatFlags.EndEllipsis Or TextFormatFlags.Right Or TextFormatFlags.RightToLeft Or
                     TextFormatFlags.SingleLine Or TextFormatFlags.VerticalCenter Or TextFormatFlags.NoPadding
@@ -479,7 +479,7 @@ Public Class UcCrmDealBoard
             Dim jewel As Color
             If IsDBNull(row("NextDue")) Then
                 due = "بلا متابعة"
-                jewel = SilaWorkspaceThemeHelper.WarningColor
+                jewel = VelratoWorkspaceThemeHelper.WarningColor
             Else
                 ' NextDue is read as UTC and shown in local time.
                 Dim moment = DateTime.SpecifyKind(CDate(row("NextDue")), DateTimeKind.Utc).ToLocalTime()
@@ -487,39 +487,39 @@ Public Class UcCrmDealBoard
                 ' and only later times today show as today.
                 If moment < DateTime.Now Then
                     due = "متأخرة • " & moment.ToString("dd/MM")
-                    jewel = SilaWorkspaceThemeHelper.DangerColor
+                    jewel = VelratoWorkspaceThemeHelper.DangerColor
                 ElseIf moment.Date = Date.Today Then
                     due = "اليوم " & moment.ToString("HH:mm")
-                    jewel = SilaWorkspaceThemeHelper.WarningColor
+                    jewel = VelratoWorkspaceThemeHelper.WarningColor
                 Else
                     due = moment.ToString("dd/MM HH:mm")
-                    jewel = SilaWorkspaceThemeHelper.SuccessColor
+                    jewel = VelratoWorkspaceThemeHelper.SuccessColor
                 End If
             End If
             Dim badgeWidth = TextRenderer.MeasureText(due, smallFont).Width + S(12)
             Dim badge = New Rectangle(inner.Right - badgeWidth, lineY, badgeWidth, S(20))
-            Dim fill = SilaWorkspaceThemeHelper.Blend(surface, jewel, 0.16F)
+            Dim fill = VelratoWorkspaceThemeHelper.Blend(surface, jewel, 0.16F)
             Using badgePath = Rounded(badge, S(10))
                 Using badgeBrush As New SolidBrush(fill)
                     g.FillPath(badgeBrush, badgePath)
                 End Using
             End Using
-            Txt(g, due, smallFont, badge, SilaWorkspaceThemeHelper.GetAccentTextColor(fill, jewel),
+            Txt(g, due, smallFont, badge, VelratoWorkspaceThemeHelper.GetAccentTextColor(fill, jewel),
                 TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter Or TextFormatFlags.RightToLeft)
             Dim owner = Convert.ToString(row("OwnerName")).Trim()
             If owner.Length > 0 Then
                 ' Initials are the first letter of at most the first two words of the owner name.
                 Dim initials = String.Concat(owner.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries).Take(2).[Select](Function(w) w.Substring(0, 1)))
                 Dim avatar = New Rectangle(inner.X, lineY - S(1), S(22), S(22))
-                Dim palette = {SilaWorkspaceThemeHelper.PrimaryColor, SilaWorkspaceThemeHelper.SuccessColor,
-                               SilaWorkspaceThemeHelper.WarningColor, SilaWorkspaceThemeHelper.DangerColor}
+                Dim palette = {VelratoWorkspaceThemeHelper.PrimaryColor, VelratoWorkspaceThemeHelper.SuccessColor,
+                               VelratoWorkspaceThemeHelper.WarningColor, VelratoWorkspaceThemeHelper.DangerColor}
                 ' Clearing the sign bit keeps the index between 0 and 3, so one owner name always
                 ' gets the same palette color here.
                 Dim tone = palette((owner.GetHashCode() And &H7FFFFFFF) Mod palette.Length)
-                Using halo As New SolidBrush(SilaWorkspaceThemeHelper.Blend(surface, tone, 0.25F))
+                Using halo As New SolidBrush(VelratoWorkspaceThemeHelper.Blend(surface, tone, 0.25F))
                     g.FillEllipse(halo, avatar)
                 End Using
-                Txt(g, initials, smallFont, avatar, SilaWorkspaceThemeHelper.GetAccentTextColor(SilaWorkspaceThemeHelper.Blend(surface, tone, 0.25F), tone),
+                Txt(g, initials, smallFont, avatar, VelratoWorkspaceThemeHelper.GetAccentTextColor(VelratoWorkspaceThemeHelper.Blend(surface, tone, 0.25F), tone),
                     TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter Or TextFormatFlags.NoPadding)
             End If
         End Using

@@ -212,7 +212,7 @@ Partial Public Class UcItemMasterManagement
 
         Else
 
-            Dim bestCategory = VelratoItemCategorySelectorLogic.FindBestSearchMatch(_categories, filterText)
+            Dim bestCategory = SilaItemCategorySelectorLogic.FindBestSearchMatch(_categories, filterText)
 
             If bestCategory IsNot Nothing Then
 
@@ -563,13 +563,13 @@ Partial Public Class UcItemMasterManagement
         End If
 
         Dim createdTreeID As Long = 0
-        Using form = VelratoAccountScreens.CreateCard("")
+        Using form = SilaAccountScreens.CreateCard("")
 
             form.TempParentTreeID = StoreAccountParentTreeID
             ' The new account name is prefilled from the store name as currently typed.
             form.TempTreeName = TxtStoreName.Text.Trim
             form.Text = "حساب مخزون جديد"
-            createdTreeID = VelratoAccountScreens.ShowForCreation(form, FindForm())
+            createdTreeID = SilaAccountScreens.ShowForCreation(form, FindForm())
 
         End Using
 

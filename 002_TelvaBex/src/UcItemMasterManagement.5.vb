@@ -28,7 +28,7 @@ Partial Public Class UcItemMasterManagement
             .StoreTreeID = ReadLong(TxtStoreTreeID.Text),
             .BranchID = If(_storeBranchShown, CType(ReadLong(TxtStoreBranchID.Text), Nullable(Of Long)), Nothing)
         }
-        ExecuteSave(Function() SilaItemMasterDataService.SaveStore(store, ConnectionString, SaveUser), UcItemMasterSection.Store)
+        ExecuteSave(Function() VelratoItemMasterDataService.SaveStore(store, ConnectionString, SaveUser), UcItemMasterSection.Store)
     End Sub
 
     ''' <summary>
@@ -55,7 +55,7 @@ Partial Public Class UcItemMasterManagement
         Try
             ' The session cache is cleared after every store add, edit or delete so cached
             ' read-only lookups are reloaded.
-            SilaReadOnlyDataLoader.ClearSessionCache()
+            VelratoReadOnlyDataLoader.ClearSessionCache()
         Catch
         End Try
     End Sub
@@ -193,7 +193,7 @@ Partial Public Class UcItemMasterManagement
         End If
 
         Try
-            Dim result As VelratoItemMasterSaveResult = SilaItemMasterDataService.DeleteCategory(
+            Dim result As VelratoItemMasterSaveResult = VelratoItemMasterDataService.DeleteCategory(
                 category.CategoryID, ConnectionString, SaveUser)
             If Not result.IsSuccess Then
                 ShowServiceError(result.Message)
@@ -239,7 +239,7 @@ Partial Public Class UcItemMasterManagement
         End If
 
         Try
-            Dim result As VelratoItemMasterSaveResult = SilaItemMasterDataService.DeleteStore(store.StoreID, ConnectionString)
+            Dim result As VelratoItemMasterSaveResult = VelratoItemMasterDataService.DeleteStore(store.StoreID, ConnectionString)
             If Not result.IsSuccess Then
                 ShowServiceError(result.Message)
                 Return
@@ -266,7 +266,7 @@ Partial Public Class UcItemMasterManagement
 
     Private Sub BtnSeriesStop_Click(sender As Object, e As EventArgs) Handles BtnSeriesStop.Click
         ExecuteStop(UcItemMasterSection.CodeSeries, ReadLong(TxtSeriesID.Text), "السلسلة",
-                    Function(id) SilaItemMasterDataService.StopCodeSeries(id, ConnectionString, SaveUser))
+                    Function(id) VelratoItemMasterDataService.StopCodeSeries(id, ConnectionString, SaveUser))
     End Sub
 
     Private Sub ExecuteStop(section As UcItemMasterSection, entityID As Long, entityName As String,
@@ -544,16 +544,16 @@ Partial Public Class UcItemMasterManagement
         ' Empty or unparsable spin values become 0 here and are left to the validation to reject.
         Dim digitCount As Integer = ReadInteger(SpnSeriesDigitCount.EditValue)
         Dim nextNumber As Long = ReadLong(SpnSeriesNextNumber.EditValue)
-        Dim validation As SilaItemCodeSeriesValidationResult =
-            SilaItemMasterDataService.ValidateCodeSeries(TxtSeriesPrefix.Text.Trim(), TxtSeriesSuffix.Text.Trim(), digitCount, nextNumber)
+        Dim validation As VelratoItemCodeSeriesValidationResult =
+            VelratoItemMasterDataService.ValidateCodeSeries(TxtSeriesPrefix.Text.Trim(), TxtSeriesSuffix.Text.Trim(), digitCount, nextNumber)
 
         If validation.IsValid Then
-            SilaWorkspaceThemeHelper.ApplySemanticForeground(LblSeriesPreview, Color.FromArgb(3, 125, 68))
+            VelratoWorkspaceThemeHelper.ApplySemanticForeground(LblSeriesPreview, Color.FromArgb(3, 125, 68))
             LblSeriesPreview.Text = "المعاينة: " & SilaItemMasterCore.FormatSeriesCode(TxtSeriesPrefix.Text.Trim(), nextNumber, digitCount, TxtSeriesSuffix.Text.Trim())
             Return
         End If
 
-        SilaWorkspaceThemeHelper.ApplySemanticForeground(LblSeriesPreview, Color.Firebrick)
+        VelratoWorkspaceThemeHelper.ApplySemanticForeground(LblSeriesPreview, Color.Firebrick)
         LblSeriesPreview.Text = "المعاينة: " & TranslateServiceMessage(validation.Message)
     End Sub
 

@@ -108,7 +108,7 @@ Public Class UcItemShortcutPanel
         EmptyHint.Visible = False
 
         Dim hadPage As Boolean
-        For Each page As SilaItemShortcutPage In _loadedSet.Pages
+        For Each page As VelratoItemShortcutPage In _loadedSet.Pages
             _pagesTable.Rows.Add(page.IDNumber, page.PageName, PageCssOf(page.PageColor), NormalBorderCss, "1")
             If page.IDNumber = _currentPageID Then hadPage = True
         Next
@@ -116,7 +116,7 @@ Public Class UcItemShortcutPanel
         ' first page.
         If Not hadPage Then _currentPageID = _loadedSet.Pages(0).IDNumber
 
-        For Each page As SilaItemShortcutPage In _loadedSet.Pages
+        For Each page As VelratoItemShortcutPage In _loadedSet.Pages
             For Each button As VelratoItemShortcutButton In page.Buttons
                 Dim fullName = button.DisplayText
                 Dim nameSize = If(fullName.Length > LongNameThreshold, "11px", "12px")
@@ -151,7 +151,7 @@ Public Class UcItemShortcutPanel
     Private Sub RefreshPriceText()
         If _loadedSet Is Nothing OrElse _itemsTable.Columns.Count = 0 Then Return
         Dim prices As New Dictionary(Of Long, String)()
-        For Each page As SilaItemShortcutPage In _loadedSet.Pages
+        For Each page As VelratoItemShortcutPage In _loadedSet.Pages
             For Each button As VelratoItemShortcutButton In page.Buttons
                 ' If one item appears on several pages, the last page's price wins. Rows with no
                 ' matching button get an empty price.
@@ -357,9 +357,9 @@ Public Class UcItemShortcutPanel
         MyBase.OnHandleCreated(e)
         ' The message filter is installed only when one of these switches is on at handle
         ' creation. Otherwise taps are taken from the view's ItemClick alone.
-        If SilaStartupPerformanceSwitches.ShortcutTileEveryTap OrElse
-           (SilaWorkspacePerformanceOptions.EnablePerformanceTrace AndAlso
-            SilaStartupPerformanceSwitches.EntryDeepTrace) Then
+        If VelratoStartupPerformanceSwitches.ShortcutTileEveryTap OrElse
+           (VelratoWorkspacePerformanceOptions.EnablePerformanceTrace AndAlso
+            VelratoStartupPerformanceSwitches.EntryDeepTrace) Then
             Application.AddMessageFilter(Me)
         End If
     End Sub
@@ -424,20 +424,20 @@ Public Class UcItemShortcutPanel
                 BeginInvoke(Sub()
                     If _releasedGesture Is gesture Then _releasedGesture = Nothing
                     If IsDisposed OrElse Disposing Then Return
-                    If SilaWorkspacePerformanceOptions.EnablePerformanceTrace AndAlso
-                       SilaStartupPerformanceSwitches.EntryDeepTrace Then
+                    If VelratoWorkspacePerformanceOptions.EnablePerformanceTrace AndAlso
+                       VelratoStartupPerformanceSwitches.EntryDeepTrace Then
                         SilaWorkspacePerformanceTrace.Write(
                             "shortcut.tile", Name,
                             "message=" & gesture.InputMessage.ToString("X", CultureInfo.InvariantCulture) &
                             ";item=" & gesture.ItemId.ToString(CultureInfo.InvariantCulture) &
                             ";accepted=" &
-                            (If(SilaStartupPerformanceSwitches.ShortcutTileEveryTap,
+                            (If(VelratoStartupPerformanceSwitches.ShortcutTileEveryTap,
                                 sameTileOnRelease, gesture.ViewEvent = "click")).ToString() &
                             ";distance=" & Math.Sqrt(gesture.DistanceSquared).ToString(
                                 "0.0", CultureInfo.InvariantCulture) &
                             ";event=" & gesture.ViewEvent)
                     End If
-                    If sameTileOnRelease AndAlso SilaStartupPerformanceSwitches.ShortcutTileEveryTap AndAlso
+                    If sameTileOnRelease AndAlso VelratoStartupPerformanceSwitches.ShortcutTileEveryTap AndAlso
                        Visible Then
                         ' المسار الموثوق: اقبل حركة التأكيد ذاتها بدل انتظار wndproc الداخلي.
                         AcceptGesture(gesture.ItemId)
@@ -475,7 +475,7 @@ Public Class UcItemShortcutPanel
         If gesture IsNot Nothing Then gesture.ViewEvent = "click"
         If e Is Nothing OrElse e.Item Is Nothing Then Return
         ' عند توفر رسائل الإدخال الحقيقية نتجاهل التأكيد العام حتى لا نكتب مرتين.
-        If SilaStartupPerformanceSwitches.ShortcutTileEveryTap AndAlso gesture IsNot Nothing Then Return
+        If VelratoStartupPerformanceSwitches.ShortcutTileEveryTap AndAlso gesture IsNot Nothing Then Return
         AcceptGesture(ItemIdForRow(e.Item.RowHandle))
     End Sub
 
@@ -491,7 +491,7 @@ Public Class UcItemShortcutPanel
 
     Friend Sub FlashAcceptedTile(itemId As Long)
         ' Flashing applies only in every-tap mode and needs a handle for the timer and repaint.
-        If Not SilaStartupPerformanceSwitches.ShortcutTileEveryTap OrElse Not IsHandleCreated Then Return
+        If Not VelratoStartupPerformanceSwitches.ShortcutTileEveryTap OrElse Not IsHandleCreated Then Return
         Dim previousItemId = _flashItemId
         _flashItemId = itemId
         ' A new tap on a different tile ends the previous tile's flash at once.

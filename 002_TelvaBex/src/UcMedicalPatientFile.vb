@@ -285,7 +285,7 @@ Public Class UcMedicalPatientFile
             ' message box below.
             Dim activeDocumentType = MedicalPatientFileService.ResolveAttachmentPreview(connectionString, patientNumber, archiveId, documentId, visitId)
             If recordedDocumentType <> activeDocumentType Then Throw New InvalidOperationException("نوع مستند المرفق المعروض لا يطابق النوع الموثق بعد إعادة التحقق؛ رُفضت المعاينة.")
-            Dim store = VelratoArchiveCenterRuntime.CreateStore()
+            Dim store = SilaArchiveCenterRuntime.CreateStore()
             Dim fileReference As New VelratoArchiveFileRef With {.Storage = SilaArchiveStorageKind.Document, .FileID = archiveId, .DocumentID = visitId, .DocumentType = activeDocumentType}
             Using preview As New FrmAttachmentPreview()
                 preview.AttachFile(store, fileReference, If(row.Table.Columns.Contains("Title"), Convert.ToString(row("Title"), CultureInfo.InvariantCulture), ""))

@@ -662,14 +662,14 @@ Partial Public Class UcSilaReligiousPanelHorizontal
     Private Sub OpenLibrary(sender As Object, e As EventArgs) Handles lblNextPrayer.Click, btnLibrary.Click
         If _runtime Is Nothing Then Return
         ' The dialog is modal and is disposed when it closes.
-        Using panel As New FrmSilaReligiousLibrary(_runtime, _canManageCompanySettings, False, _compactPresentation OrElse sender Is lblNextPrayer)
+        Using panel As New FrmVelratoReligiousLibrary(_runtime, _canManageCompanySettings, False, _compactPresentation OrElse sender Is lblNextPrayer)
             panel.ShowDialog(FindForm())
         End Using
     End Sub
 
     Private Sub OpenSettings(sender As Object, e As EventArgs) Handles btnSettings.Click
         If _runtime Is Nothing Then Return
-        Using panel As New FrmSilaReligiousLibrary(_runtime, _canManageCompanySettings, True, False)
+        Using panel As New FrmVelratoReligiousLibrary(_runtime, _canManageCompanySettings, True, False)
             panel.ShowDialog(FindForm())
         End Using
     End Sub
@@ -744,7 +744,7 @@ Partial Public Class UcSilaReligiousPanelHorizontal
 
     Private Sub UpdatePrayerHighlight()
         If prayerTable Is Nothing Then Return
-        Dim baseColor = SilaWorkspaceThemeHelper.WindowColor
+        Dim baseColor = VelratoWorkspaceThemeHelper.WindowColor
         Dim prayerIndex = 0
         For Each panel In {pnlFajr, pnlSunrise, pnlDhuhr, pnlAsr, pnlMaghrib, pnlIsha}
             ' This relies on the integer values of SilaReligiousPrayerName following the same
@@ -752,15 +752,15 @@ Partial Public Class UcSilaReligiousPanelHorizontal
             ' moves the highlight to the wrong cell.
             Dim isActive = _nextPrayer.HasValue AndAlso CInt(_nextPrayer.Value) = prayerIndex
             panel.Appearance.BackColor = If(isActive,
-                SilaWorkspaceThemeHelper.Blend(baseColor, SilaWorkspaceThemeHelper.PrimaryColor, 0.12F),
+                VelratoWorkspaceThemeHelper.Blend(baseColor, VelratoWorkspaceThemeHelper.PrimaryColor, 0.12F),
                 baseColor)
             panel.Appearance.Options.UseBackColor = True
             For Each child As Control In panel.Controls
                 Dim label = TryCast(child, LabelControl)
                 If label IsNot Nothing Then
                     label.Appearance.ForeColor = If(isActive,
-                        SilaWorkspaceThemeHelper.GetAccentTextColor(panel.Appearance.BackColor, SilaWorkspaceThemeHelper.PrimaryColor),
-                        SilaWorkspaceThemeHelper.GetTextColor(panel.Appearance.BackColor))
+                        VelratoWorkspaceThemeHelper.GetAccentTextColor(panel.Appearance.BackColor, VelratoWorkspaceThemeHelper.PrimaryColor),
+                        VelratoWorkspaceThemeHelper.GetTextColor(panel.Appearance.BackColor))
                     label.Appearance.Options.UseForeColor = True
                 End If
             Next
@@ -770,22 +770,22 @@ Partial Public Class UcSilaReligiousPanelHorizontal
 
     Private Sub ApplyTheme()
         If IsDisposed OrElse Disposing Then Return
-        Dim controlColor = SilaWorkspaceThemeHelper.ControlColor
-        Dim windowColor = SilaWorkspaceThemeHelper.WindowColor
-        Dim warmPanelColor = SilaWorkspaceThemeHelper.Blend(windowColor, Color.Goldenrod, 0.06F)
-        Dim noticePanelColor = SilaWorkspaceThemeHelper.Blend(windowColor, Color.Goldenrod, 0.14F)
+        Dim controlColor = VelratoWorkspaceThemeHelper.ControlColor
+        Dim windowColor = VelratoWorkspaceThemeHelper.WindowColor
+        Dim warmPanelColor = VelratoWorkspaceThemeHelper.Blend(windowColor, Color.Goldenrod, 0.06F)
+        Dim noticePanelColor = VelratoWorkspaceThemeHelper.Blend(windowColor, Color.Goldenrod, 0.14F)
 
         Appearance.BackColor = controlColor
         Appearance.Options.UseBackColor = True
         cardPanel.Appearance.BackColor = windowColor
         cardPanel.Appearance.Options.UseBackColor = True
-        cardPanel.Appearance.BorderColor = SilaWorkspaceThemeHelper.BorderColor
+        cardPanel.Appearance.BorderColor = VelratoWorkspaceThemeHelper.BorderColor
         cardPanel.Appearance.Options.UseBorderColor = True
         pnlHeader.Appearance.BackColor = windowColor
         pnlHeader.Appearance.Options.UseBackColor = True
         pnlSound.Appearance.BackColor = windowColor
         pnlSound.Appearance.Options.UseBackColor = True
-        pnlNextPrayer.Appearance.BackColor = SilaWorkspaceThemeHelper.Blend(windowColor, SilaWorkspaceThemeHelper.PrimaryColor, 0.08F)
+        pnlNextPrayer.Appearance.BackColor = VelratoWorkspaceThemeHelper.Blend(windowColor, VelratoWorkspaceThemeHelper.PrimaryColor, 0.08F)
         pnlNextPrayer.Appearance.Options.UseBackColor = True
         pnlSmartContent.Appearance.BackColor = warmPanelColor
         pnlSmartContent.Appearance.Options.UseBackColor = True
@@ -798,11 +798,11 @@ Partial Public Class UcSilaReligiousPanelHorizontal
             ' Text colours follow each label's parent surface. Next, the next-prayer and date
             ' labels get accent and muted colours, and the prayer cells are recoloured for the new
             ' theme.
-            label.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetTextColor(SilaWorkspaceThemeHelper.GetSurfaceColor(label.Parent))
+            label.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetTextColor(VelratoWorkspaceThemeHelper.GetSurfaceColor(label.Parent))
             label.Appearance.Options.UseForeColor = True
         Next
-        lblNextPrayer.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetAccentTextColor(pnlNextPrayer.Appearance.BackColor, SilaWorkspaceThemeHelper.PrimaryColor)
-        lblDates.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetMutedTextColor(windowColor)
+        lblNextPrayer.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetAccentTextColor(pnlNextPrayer.Appearance.BackColor, VelratoWorkspaceThemeHelper.PrimaryColor)
+        lblDates.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetMutedTextColor(windowColor)
         UpdatePrayerHighlight()
     End Sub
 

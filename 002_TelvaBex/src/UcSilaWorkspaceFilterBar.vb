@@ -170,7 +170,7 @@ Public Class UcSilaWorkspaceFilterBar
         ' period becomes the week key even if the other end was kept.
         If deFrom.EditValue IsNot Nothing AndAlso deTo.EditValue IsNot Nothing Then Return
 
-        Dim defaultRange = SilaWorkspaceDateRangeHelper.CurrentWeek(Nothing)
+        Dim defaultRange = VelratoWorkspaceDateRangeHelper.CurrentWeek(Nothing)
         BeginSuppressEvents()
         Try
             If deFrom.EditValue Is Nothing Then
@@ -222,7 +222,7 @@ Public Class UcSilaWorkspaceFilterBar
         ' Does nothing while period selection is disabled or while events are suppressed.
         If EventsSuppressed OrElse Not _periodSelectionEnabled Then Return
 
-        Dim normalizedRange = SilaWorkspaceDateRangeHelper.Resolve(periodKey, Nothing)
+        Dim normalizedRange = VelratoWorkspaceDateRangeHelper.Resolve(periodKey, Nothing)
         SetDateRange(normalizedRange.FromDate, normalizedRange.ToDate, normalizedRange.PeriodKey)
         ' Forces the new dates to be drawn before DateRangeCommitted handlers run, which may block
         ' the UI while they load.

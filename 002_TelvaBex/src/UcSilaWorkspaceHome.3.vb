@@ -162,25 +162,25 @@ Partial Public Class UcSilaWorkspaceHome
         If IsDisposed OrElse Disposing Then Return
 
         ' The light theme forces white surfaces; only the dark theme uses the helper colors.
-        Dim baseColor As Color = If(SilaWorkspaceThemeHelper.IsDarkTheme, SilaWorkspaceThemeHelper.ControlColor, Color.White)
-        Dim windowsColor As Color = If(SilaWorkspaceThemeHelper.IsDarkTheme, SilaWorkspaceThemeHelper.WindowColor, Color.White)
-        Dim primaryTextColor As Color = SilaWorkspaceThemeHelper.GetTextColor(baseColor)
-        Dim mutedTextColor As Color = SilaWorkspaceThemeHelper.GetMutedTextColor(baseColor)
-        Dim borderColor As Color = SilaWorkspaceThemeHelper.BorderColor
+        Dim baseColor As Color = If(VelratoWorkspaceThemeHelper.IsDarkTheme, VelratoWorkspaceThemeHelper.ControlColor, Color.White)
+        Dim windowsColor As Color = If(VelratoWorkspaceThemeHelper.IsDarkTheme, VelratoWorkspaceThemeHelper.WindowColor, Color.White)
+        Dim primaryTextColor As Color = VelratoWorkspaceThemeHelper.GetTextColor(baseColor)
+        Dim mutedTextColor As Color = VelratoWorkspaceThemeHelper.GetMutedTextColor(baseColor)
+        Dim borderColor As Color = VelratoWorkspaceThemeHelper.BorderColor
         ' Hover and pressed tiles blend 8% and 20% of the primary color into the base.
-        Dim hoverColor As Color = SilaWorkspaceThemeHelper.Blend(baseColor, SilaWorkspaceThemeHelper.PrimaryColor, 0.08F)
-        Dim pressedColor As Color = SilaWorkspaceThemeHelper.Blend(baseColor, SilaWorkspaceThemeHelper.PrimaryColor, 0.2F)
+        Dim hoverColor As Color = VelratoWorkspaceThemeHelper.Blend(baseColor, VelratoWorkspaceThemeHelper.PrimaryColor, 0.08F)
+        Dim pressedColor As Color = VelratoWorkspaceThemeHelper.Blend(baseColor, VelratoWorkspaceThemeHelper.PrimaryColor, 0.2F)
 
         Appearance.BackColor = baseColor
         Appearance.Options.UseBackColor = True
 
-        SilaWorkspaceThemeHelper.ApplyPanel(pnlHomeHeader, True, False)
-        SilaWorkspaceThemeHelper.ApplyPanel(pnlHeaderText, True, False)
-        SilaWorkspaceThemeHelper.ApplyPanel(pnlUtilities, True, False)
-        SilaWorkspaceThemeHelper.ApplyPanel(pnlAppsViewport, False, False)
-        SilaWorkspaceThemeHelper.ApplyPanel(pnlAppsAndFooter, False, False)
-        SilaWorkspaceThemeHelper.ApplyPanel(pnlAppsSurface, False, False)
-        SilaWorkspaceThemeHelper.ApplyPanel(pnlShortcutsHost, False, False)
+        VelratoWorkspaceThemeHelper.ApplyPanel(pnlHomeHeader, True, False)
+        VelratoWorkspaceThemeHelper.ApplyPanel(pnlHeaderText, True, False)
+        VelratoWorkspaceThemeHelper.ApplyPanel(pnlUtilities, True, False)
+        VelratoWorkspaceThemeHelper.ApplyPanel(pnlAppsViewport, False, False)
+        VelratoWorkspaceThemeHelper.ApplyPanel(pnlAppsAndFooter, False, False)
+        VelratoWorkspaceThemeHelper.ApplyPanel(pnlAppsSurface, False, False)
+        VelratoWorkspaceThemeHelper.ApplyPanel(pnlShortcutsHost, False, False)
 
         ' These explicit colors are applied after ApplyPanel, so they override what it set.
         For Each panel As PanelControl In {pnlHomeHeader,
@@ -233,7 +233,7 @@ Partial Public Class UcSilaWorkspaceHome
         picWorkspaceLogo.Properties.Appearance.Options.UseBackColor = True
         ' The logo is chosen from the surface color just assigned, so it matches the actual
         ' background.
-        Dim logoSvg As SvgImage = If(SilaWorkspaceThemeHelper.IsDarkSurface(pnlAppsAndFooter.Appearance.BackColor), workspaceLogoDark, workspaceLogoLight)
+        Dim logoSvg As SvgImage = If(VelratoWorkspaceThemeHelper.IsDarkSurface(pnlAppsAndFooter.Appearance.BackColor), workspaceLogoDark, workspaceLogoLight)
         If picWorkspaceLogo.SvgImage IsNot logoSvg Then
             picWorkspaceLogo.SvgImage = logoSvg
         End If
@@ -245,8 +245,8 @@ Partial Public Class UcSilaWorkspaceHome
 
         ' The card always uses WindowColor, even in the light theme where the surrounding surface
         ' is white.
-        Dim cardColor As Color = SilaWorkspaceThemeHelper.WindowColor
-        Dim textColor As Color = SilaWorkspaceThemeHelper.GetTextColor(cardColor)
+        Dim cardColor As Color = VelratoWorkspaceThemeHelper.WindowColor
+        Dim textColor As Color = VelratoWorkspaceThemeHelper.GetTextColor(cardColor)
         pnlMyDay.Appearance.BackColor = cardColor
         pnlMyDay.Appearance.ForeColor = textColor
         pnlMyDay.Appearance.BorderColor = borderColor
@@ -257,7 +257,7 @@ Partial Public Class UcSilaWorkspaceHome
         pnlMyDayHeader.Appearance.BackColor = cardColor
         pnlMyDayHeader.Appearance.Options.UseBackColor = True
         lblMyDayTitle.Appearance.ForeColor = textColor
-        lblMyDayEmpty.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetMutedTextColor(cardColor)
+        lblMyDayEmpty.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetMutedTextColor(cardColor)
         lblMyDayEmpty.Appearance.BackColor = cardColor
         lblMyDayEmpty.Appearance.Options.UseBackColor = True
 
@@ -268,7 +268,7 @@ Partial Public Class UcSilaWorkspaceHome
         gvMyDay.Appearance.Row.ForeColor = textColor
         gvMyDay.Appearance.Row.Options.UseBackColor = True
         gvMyDay.Appearance.Row.Options.UseForeColor = True
-        gvMyDay.Appearance.HorzLine.BackColor = SilaWorkspaceThemeHelper.Blend(cardColor, textColor, 0.1F)
+        gvMyDay.Appearance.HorzLine.BackColor = VelratoWorkspaceThemeHelper.Blend(cardColor, textColor, 0.1F)
         gvMyDay.Appearance.HorzLine.Options.UseBackColor = True
         pnlMyDayHandle.Appearance.BorderColor = borderColor
         pnlMyDayHandle.Appearance.Options.UseBorderColor = True
@@ -291,14 +291,14 @@ Partial Public Class UcSilaWorkspaceHome
 
         Dim iconBackground As String = ColorTranslator.ToHtml(iconSurface)
         Dim iconHoverBackground As String = ColorTranslator.ToHtml(
-            SilaWorkspaceThemeHelper.Blend(iconSurface, SilaWorkspaceThemeHelper.PrimaryColor, 0.1F))
+            VelratoWorkspaceThemeHelper.Blend(iconSurface, VelratoWorkspaceThemeHelper.PrimaryColor, 0.1F))
         Dim iconActiveBackground As String = ColorTranslator.ToHtml(
-            SilaWorkspaceThemeHelper.Blend(iconSurface, SilaWorkspaceThemeHelper.PrimaryColor, 0.22F))
+            VelratoWorkspaceThemeHelper.Blend(iconSurface, VelratoWorkspaceThemeHelper.PrimaryColor, 0.22F))
         Dim captionColor As String = ColorTranslator.ToHtml(textColor)
         Dim outlineColor As String = ColorTranslator.ToHtml(borderColor)
         ' This reads the control back color that ApplyWorkspaceTheme set earlier, so it must run
         ' after that assignment.
-        Dim mutedColor As String = ColorTranslator.ToHtml(SilaWorkspaceThemeHelper.GetMutedTextColor(Appearance.BackColor))
+        Dim mutedColor As String = ColorTranslator.ToHtml(VelratoWorkspaceThemeHelper.GetMutedTextColor(Appearance.BackColor))
 
         tileViewApps.TileHtmlTemplate.Styles = ApplyTemplateColors(_appsDesignerStyles, iconBackground, iconHoverBackground,
                                                                   iconActiveBackground, captionColor, mutedColor, outlineColor)
@@ -488,7 +488,7 @@ Partial Public Class UcSilaWorkspaceHome
         RefreshMyDayFoldChoice()
         _myDayFoldChoice = folded
         If remember AndAlso Not String.IsNullOrEmpty(_myDayFoldKey) Then
-            SilaWorkspaceHomeMyDayState.Save(_myDayFoldKey, folded)
+            VelratoWorkspaceHomeMyDayState.Save(_myDayFoldKey, folded)
         End If
 
         LayoutMyDayCard()
@@ -500,7 +500,7 @@ Partial Public Class UcSilaWorkspaceHome
         If LicenseManager.UsageMode <> LicenseUsageMode.Designtime Then
             Try
                 Dim session As VelratoSessionContext = VelratoSessionContext.Current
-                nextKey = SilaWorkspaceHomeMyDayState.BuildKey(session.ServerName, session.DatabaseName, session.UserNumber)
+                nextKey = VelratoWorkspaceHomeMyDayState.BuildKey(session.ServerName, session.DatabaseName, session.UserNumber)
             Catch ex As Exception
                 nextKey = String.Empty
             End Try
@@ -515,7 +515,7 @@ Partial Public Class UcSilaWorkspaceHome
         Dim firstLookup As Boolean = _myDayFoldKey Is Nothing
         _myDayFoldKey = nextKey
         If nextKey.Length > 0 Then
-            _myDayFoldChoice = SilaWorkspaceHomeMyDayState.Load(nextKey)
+            _myDayFoldChoice = VelratoWorkspaceHomeMyDayState.Load(nextKey)
         ElseIf Not firstLookup Then
             _myDayFoldChoice = Nothing
         End If

@@ -149,7 +149,7 @@ Partial Public Class UcSilaWorkspaceHome
         ApplyTileGeometry(tileViewApps, itemSize, gap, padding)
         ApplyTileGeometry(tileViewAdministration, itemSize, gap, padding)
         shortcutRibbonSurface.ApplyLayoutProfile(itemSize, gap, padding, density = WorkspaceHomeVisualDensity.Compact)
-        ApplyTileHtmlTheme(If(SilaWorkspaceThemeHelper.IsDarkTheme, SilaWorkspaceThemeHelper.WindowColor, Color.White), SilaWorkspaceThemeHelper.GetTextColor(Appearance.BackColor), SilaWorkspaceThemeHelper.BorderColor)
+        ApplyTileHtmlTheme(If(VelratoWorkspaceThemeHelper.IsDarkTheme, VelratoWorkspaceThemeHelper.WindowColor, Color.White), VelratoWorkspaceThemeHelper.GetTextColor(Appearance.BackColor), VelratoWorkspaceThemeHelper.BorderColor)
     End Sub
 
     Private Function WorkspaceScale() As Single
@@ -169,7 +169,7 @@ Partial Public Class UcSilaWorkspaceHome
         ' EndUpdate runs in Finally so a failed snapshot cannot leave the grid locked.
         gridAdministration.BeginUpdate()
         Try
-            gridAdministration.DataSource = SilaWorkspaceHomeUtilityPolicy.CreateSnapshot(authenticated, permitted, sourceSvg, sourceRaster)
+            gridAdministration.DataSource = VelratoWorkspaceHomeUtilityPolicy.CreateSnapshot(authenticated, permitted, sourceSvg, sourceRaster)
         Finally
             gridAdministration.EndUpdate()
         End Try
@@ -189,7 +189,7 @@ Partial Public Class UcSilaWorkspaceHome
         If svg Is Nothing AndAlso raster IsNot Nothing Then Return raster
         If svg Is Nothing Then svg = svgLauncherIcons(fallbackKey)
         If svg Is Nothing Then Return Nothing
-        Dim paletteKey = SilaWorkspaceThemeHelper.IconPaletteKey
+        Dim paletteKey = VelratoWorkspaceThemeHelper.IconPaletteKey
         ' Rendered icons depend on the theme palette, so the cache is emptied whenever the palette
         ' key changes.
         If _sourceImagePalette <> paletteKey Then
@@ -199,7 +199,7 @@ Partial Public Class UcSilaWorkspaceHome
         Dim image As Image = Nothing
         ' The cache is keyed by the SvgImage instance and renders each one once at 64x64.
         If _sourceImages.TryGetValue(svg, image) Then Return image
-        image = SilaWorkspaceThemeHelper.RenderSvgIcon(svg, New Size(64, 64))
+        image = VelratoWorkspaceThemeHelper.RenderSvgIcon(svg, New Size(64, 64))
         _sourceImages.Add(svg, image)
         Return image
     End Function
@@ -217,7 +217,7 @@ Partial Public Class UcSilaWorkspaceHome
 
     Private Sub tileViewAdministration_CustomUnboundColumnData(ByVal sender As Object, ByVal e As CustomColumnDataEventArgs) Handles tileViewAdministration.CustomUnboundColumnData
         If Not e.IsGetData OrElse e.Column IsNot colAdministrationTileImage Then Return
-        Dim utilities = TryCast(gridAdministration.DataSource, IList(Of SilaWorkspaceHomeUtilityDefinition))
+        Dim utilities = TryCast(gridAdministration.DataSource, IList(Of VelratoWorkspaceHomeUtilityDefinition))
         If utilities Is Nothing OrElse e.ListSourceRowIndex < 0 OrElse e.ListSourceRowIndex >= utilities.Count Then Return
         Dim utility = utilities(e.ListSourceRowIndex)
         ' The Settings utility always uses the "UtilitySettings" icon key instead of its own key.
@@ -228,7 +228,7 @@ Partial Public Class UcSilaWorkspaceHome
     Private Sub utilityToolTips_GetActiveObjectInfo(ByVal sender As Object, ByVal e As ToolTipControllerGetActiveObjectInfoEventArgs) Handles utilityToolTips.GetActiveObjectInfo
         If e.SelectedControl IsNot gridAdministration Then Return
         Dim hit = tileViewAdministration.CalcHitInfo(e.ControlMousePosition)
-        Dim utility = TryCast(tileViewAdministration.GetRow(hit.RowHandle), SilaWorkspaceHomeUtilityDefinition)
+        Dim utility = TryCast(tileViewAdministration.GetRow(hit.RowHandle), VelratoWorkspaceHomeUtilityDefinition)
         If utility IsNot Nothing Then e.Info = New ToolTipControlInfo(utility, utility.ToolTip)
     End Sub
 

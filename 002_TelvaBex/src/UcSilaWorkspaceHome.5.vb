@@ -16,7 +16,7 @@ Partial Public Class UcSilaWorkspaceHome
            IsDisposed OrElse Disposing OrElse
            Visible = False OrElse
            LicenseManager.UsageMode = LicenseUsageMode.Designtime OrElse
-           SilaWorkspaceAuthorizationService.CurrentUserNumber() < 0 Then
+           VelratoWorkspaceAuthorizationService.CurrentUserNumber() < 0 Then
             Return
         End If
 
@@ -213,7 +213,7 @@ Partial Public Class UcSilaWorkspaceHome
     Private Function MyDayRowImage(svg As SvgImage) As Image
 
         If svg Is Nothing Then Return Nothing
-        Dim palette = SilaWorkspaceThemeHelper.IconPaletteKey
+        Dim palette = VelratoWorkspaceThemeHelper.IconPaletteKey
         ' The cache is keyed by SvgImage instance. A theme palette change drops all bitmaps so
         ' icons are redrawn in the new colors.
         If _myDayIconPalette <> palette Then
@@ -222,7 +222,7 @@ Partial Public Class UcSilaWorkspaceHome
         End If
         Dim cached As Image = Nothing
         If _myDayIconImages.TryGetValue(svg, cached) Then Return cached
-        Dim image = SilaWorkspaceThemeHelper.RenderSvgIcon(svg, New Size(24, 24))
+        Dim image = VelratoWorkspaceThemeHelper.RenderSvgIcon(svg, New Size(24, 24))
         _myDayIconImages.Add(svg, image)
         Return image
 
@@ -274,7 +274,7 @@ Partial Public Class UcSilaWorkspaceHome
 
         If e Is Nothing OrElse e.Item Is Nothing Then Return
 
-        Dim utility As SilaWorkspaceHomeUtilityDefinition = TryCast(tileViewAdministration.GetRow(e.Item.RowHandle), SilaWorkspaceHomeUtilityDefinition)
+        Dim utility As VelratoWorkspaceHomeUtilityDefinition = TryCast(tileViewAdministration.GetRow(e.Item.RowHandle), VelratoWorkspaceHomeUtilityDefinition)
         ' Tiles for utilities the user is not allowed to use raise nothing.
         If utility IsNot Nothing AndAlso utility.Allowed Then RaiseEvent UtilityRequested(utility.Kind)
 

@@ -26,13 +26,13 @@ Partial Public Class UcSilaWorkspaceMetricCard
         ' controls here must be skipped.
         If IsDisposed OrElse Disposing Then Return
 
-        Dim surfaceBackColor = SilaWorkspaceThemeHelper.WindowColor
-        Dim surfaceTextColor = SilaWorkspaceThemeHelper.GetTextColor(surfaceBackColor)
-        Dim mutedTextColor = SilaWorkspaceThemeHelper.GetMutedTextColor(surfaceBackColor)
+        Dim surfaceBackColor = VelratoWorkspaceThemeHelper.WindowColor
+        Dim surfaceTextColor = VelratoWorkspaceThemeHelper.GetTextColor(surfaceBackColor)
+        Dim mutedTextColor = VelratoWorkspaceThemeHelper.GetMutedTextColor(surfaceBackColor)
 
-        BackColor = SilaWorkspaceThemeHelper.ControlColor
+        BackColor = VelratoWorkspaceThemeHelper.ControlColor
         pnlCard.Appearance.BackColor = surfaceBackColor
-        pnlCard.Appearance.BorderColor = SilaWorkspaceThemeHelper.BorderColor
+        pnlCard.Appearance.BorderColor = VelratoWorkspaceThemeHelper.BorderColor
         pnlCard.Appearance.Options.UseBackColor = True
         pnlCard.Appearance.Options.UseBorderColor = True
         lblCaption.Appearance.ForeColor = mutedTextColor

@@ -30,16 +30,16 @@ Public Class UcSilaWorkspaceRibbonSurface
     End Sub
 
     Private Sub ApplyWorkspaceTheme()
-        Dim borderColor = SilaWorkspaceThemeHelper.ControlColor
+        Dim borderColor = VelratoWorkspaceThemeHelper.ControlColor
 
         Me.Appearance.BackColor = borderColor
         Me.Appearance.Options.UseBackColor = True
         Me.BackColor = borderColor
 
-        lblEmpty.Appearance.ForeColor = SilaWorkspaceThemeHelper.DisabledTextColor
+        lblEmpty.Appearance.ForeColor = VelratoWorkspaceThemeHelper.DisabledTextColor
         lblEmpty.Appearance.Options.UseForeColor = True
 
-        pnlRibbonSeparator.BackColor = SilaWorkspaceThemeHelper.BorderColor
+        pnlRibbonSeparator.BackColor = VelratoWorkspaceThemeHelper.BorderColor
 
         ribbonCommands.Refresh()
     End Sub
@@ -90,7 +90,7 @@ Public Class UcSilaWorkspaceRibbonSurface
 
         If hasCommands Then
             SilaWorkspaceRibbonVisibilityPolicy.ReconcileRibbon(ribbonCommands, True)
-            SilaWorkspaceRibbonReducePolicy.Apply(ribbonCommands)
+            VelratoWorkspaceRibbonReducePolicy.Apply(ribbonCommands)
         Else
             pageCommands.Visible = False
             lblEmpty.BringToFront()
@@ -139,17 +139,17 @@ Public Class UcSilaWorkspaceRibbonSurface
                         _generatedItems.Add(item)
                         Dim itemLink = ribbonGroup.ItemLinks.Add(item)
                         itemLink.BeginGroup = command.BeginGroup
-                        SilaWorkspaceRibbonReducePolicy.ApplyLinkStyle(itemLink, command.RibbonStyle)
+                        VelratoWorkspaceRibbonReducePolicy.ApplyLinkStyle(itemLink, command.RibbonStyle)
                         _visibleCommands.Add(command)
                     Next
 
-                    SilaWorkspaceRibbonReducePolicy.ApplyGroupIcon(ribbonGroup)
+                    VelratoWorkspaceRibbonReducePolicy.ApplyGroupIcon(ribbonGroup)
                 Next
             End If
 
             Dim hasCommands = _visibleCommands.Count > 0
             SilaWorkspaceRibbonVisibilityPolicy.ReconcileRibbon(ribbonCommands, True)
-            SilaWorkspaceRibbonReducePolicy.Apply(ribbonCommands)
+            VelratoWorkspaceRibbonReducePolicy.Apply(ribbonCommands)
             ribbonCommands.Visible = hasCommands
             lblEmpty.Visible = Not hasCommands
 
@@ -162,7 +162,7 @@ Public Class UcSilaWorkspaceRibbonSurface
     End Sub
 
     Private Sub ApplyRibbonLayout()
-        SilaWorkspaceRibbonLayoutPolicy.Apply(ribbonCommands, Me, VelratoWorkspaceRibbonPresentationMode.SingleSurface)
+        VelratoWorkspaceRibbonLayoutPolicy.Apply(ribbonCommands, Me, VelratoWorkspaceRibbonPresentationMode.SingleSurface)
     End Sub
 
     Private Function CreateRibbonItem(command As VelratoWorkspaceCommandDefinition) As BarItem
@@ -190,7 +190,7 @@ Public Class UcSilaWorkspaceRibbonSurface
         ' chosen value.
         item.Caption = If(String.IsNullOrWhiteSpace(command.Caption), command.DisplayCaption, command.Caption).Trim()
         item.Enabled = command.Allowed AndAlso command.Enabled
-        item.RibbonStyle = SilaWorkspaceRibbonReducePolicy.AllowAllSizes(command.RibbonStyle)
+        item.RibbonStyle = VelratoWorkspaceRibbonReducePolicy.AllowAllSizes(command.RibbonStyle)
         item.Tag = command
         item.Hint = command.Description
 
@@ -236,7 +236,7 @@ Public Class UcSilaWorkspaceRibbonSurface
     End Sub
 
     Private Sub ClearGeneratedContent()
-        SilaWorkspaceRibbonReducePolicy.Clear(ribbonCommands)
+        VelratoWorkspaceRibbonReducePolicy.Clear(ribbonCommands)
 
         ' Only groups still on the page are removed.
         For Each ribbonGroup In _generatedGroups.ToArray()

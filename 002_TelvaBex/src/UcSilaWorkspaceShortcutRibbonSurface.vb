@@ -115,11 +115,11 @@ Public Class UcSilaWorkspaceShortcutRibbonSurface
     Public Sub ApplyWorkspaceTheme()
         ' A theme change can still arrive while the control is being torn down.
         If IsDisposed Then Return
-        Dim workspaceSurface = If(SilaWorkspaceThemeHelper.IsDarkTheme, SilaWorkspaceThemeHelper.ControlColor, Color.White)
-        Dim tileSurface = If(SilaWorkspaceThemeHelper.IsDarkTheme, SilaWorkspaceThemeHelper.WindowColor, Color.White)
-        Dim textColor = SilaWorkspaceThemeHelper.GetTextColor(workspaceSurface)
-        Dim mutedTextColor = SilaWorkspaceThemeHelper.GetMutedTextColor(workspaceSurface)
-        Dim borderColor = SilaWorkspaceThemeHelper.BorderColor
+        Dim workspaceSurface = If(VelratoWorkspaceThemeHelper.IsDarkTheme, VelratoWorkspaceThemeHelper.ControlColor, Color.White)
+        Dim tileSurface = If(VelratoWorkspaceThemeHelper.IsDarkTheme, VelratoWorkspaceThemeHelper.WindowColor, Color.White)
+        Dim textColor = VelratoWorkspaceThemeHelper.GetTextColor(workspaceSurface)
+        Dim mutedTextColor = VelratoWorkspaceThemeHelper.GetMutedTextColor(workspaceSurface)
+        Dim borderColor = VelratoWorkspaceThemeHelper.BorderColor
 
         Appearance.BackColor = workspaceSurface
         Appearance.Options.UseBackColor = True
@@ -129,10 +129,10 @@ Public Class UcSilaWorkspaceShortcutRibbonSurface
         tileViewShortcuts.Appearance.EmptySpace.Options.UseBackColor = True
         tileViewShortcuts.Appearance.ItemNormal.BackColor = Color.Transparent
         tileViewShortcuts.Appearance.ItemNormal.Options.UseBackColor = True
-        tileViewShortcuts.Appearance.ItemHovered.BackColor = SilaWorkspaceThemeHelper.HotTrackedColor
+        tileViewShortcuts.Appearance.ItemHovered.BackColor = VelratoWorkspaceThemeHelper.HotTrackedColor
         tileViewShortcuts.Appearance.ItemHovered.Options.UseBackColor = True
-        tileViewShortcuts.Appearance.ItemPressed.BackColor = SilaWorkspaceThemeHelper.Blend(
-            workspaceSurface, SilaWorkspaceThemeHelper.PrimaryColor, 0.18F)
+        tileViewShortcuts.Appearance.ItemPressed.BackColor = VelratoWorkspaceThemeHelper.Blend(
+            workspaceSurface, VelratoWorkspaceThemeHelper.PrimaryColor, 0.18F)
         tileViewShortcuts.Appearance.ItemPressed.Options.UseBackColor = True
         tileViewShortcuts.TileHtmlTemplate.Styles = ApplyTemplateColors(ApplyResponsiveIconGeometry(_designerTileStyles), tileSurface, textColor, mutedTextColor, borderColor)
         ' Tiles are redrawn so the new template styles take effect.

@@ -142,7 +142,7 @@ Public Class UcVelratoAttachments
         phoneUploadChecked = True
         Try
             Dim connectionString = MedicalClinicalSql.ConnectionString()
-            phoneUploadAvailable = Await Task.Run(Function() VelratoArchivePhoneUpload.Available(connectionString))
+            phoneUploadAvailable = Await Task.Run(Function() SilaArchivePhoneUpload.Available(connectionString))
         Catch ex As Exception
             phoneUploadAvailable = False
         End Try
@@ -372,11 +372,11 @@ Public Class UcVelratoAttachments
         Catch ex As Exception
         End Try
         ' Preparation runs only when the policy is automatic.
-        If Not VelratoArchivePreparePolicy.Automatic() Then Return
+        If Not SilaArchivePreparePolicy.Automatic() Then Return
         ' Files that VelratoArchiveAudioPlayer.Supports accepts get no content preparation.
         entry.PrepareContent = Not VelratoArchiveAudioPlayer.Supports(entry.FileName)
         entry.PreparationChosen = True
-        Await VelratoArchivePreparation.QueueAsync(entry, Nothing, SilaArchiveStorageKind.Document, Nothing)
+        Await SilaArchivePreparation.QueueAsync(entry, Nothing, SilaArchiveStorageKind.Document, Nothing)
         If entry.PreparationError.Length > 0 Then StatusLabel.Text = entry.PreparationError
     End Function
 

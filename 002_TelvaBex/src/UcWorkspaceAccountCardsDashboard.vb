@@ -22,7 +22,7 @@ Public Class UcWorkspaceAccountCardsDashboard
             Dim rowHandle As Integer = gvDetails.GetRowHandle(e.ListSourceRowIndex)
             Dim amount As Object = Nothing
             Dim lines As IReadOnlyList(Of SilaScopedAccountCurrencyLine) = Nothing
-            If SilaAccountCardsWorkspaceDashboardProvider.TryGetBalanceCell(gvDetails.GetDataRow(rowHandle), amount, lines) Then
+            If VelratoAccountCardsWorkspaceDashboardProvider.TryGetBalanceCell(gvDetails.GetDataRow(rowHandle), amount, lines) Then
                 e.DisplayText = If(TypeOf amount Is Decimal,
                                    String.Format(Globalization.CultureInfo.CurrentCulture, "{0:n3}", amount),
                                    Convert.ToString(amount, Globalization.CultureInfo.CurrentCulture))
@@ -39,7 +39,7 @@ Public Class UcWorkspaceAccountCardsDashboard
 
         Dim amount As Object = Nothing
         Dim lines As IReadOnlyList(Of SilaScopedAccountCurrencyLine) = Nothing
-        If Not SilaAccountCardsWorkspaceDashboardProvider.TryGetBalanceCell(gvDetails.GetDataRow(e.RowHandle), amount, lines) Then
+        If Not VelratoAccountCardsWorkspaceDashboardProvider.TryGetBalanceCell(gvDetails.GetDataRow(e.RowHandle), amount, lines) Then
             e.DisplayText = "غير متاح"
             Return
         End If
@@ -67,7 +67,7 @@ Public Class UcWorkspaceAccountCardsDashboard
 
         Dim amount As Object = Nothing
         Dim lines As IReadOnlyList(Of SilaScopedAccountCurrencyLine) = Nothing
-        If Not SilaAccountCardsWorkspaceDashboardProvider.TryGetBalanceCell(gvDetails.GetDataRow(e.RowHandle), amount, lines) Then
+        If Not VelratoAccountCardsWorkspaceDashboardProvider.TryGetBalanceCell(gvDetails.GetDataRow(e.RowHandle), amount, lines) Then
             Return
         End If
 

@@ -330,8 +330,8 @@ Public Class UcWorkspaceInventoryDashboard
         For Each column As DevExpress.XtraGrid.Columns.GridColumn In view.Columns
             ' Technical fields are hidden before any definition is looked at, so a definition
             ' cannot make them visible.
-            If VelratoWorkspaceUiPolicy.IsTechnicalFieldName(column.FieldName) Then
-                VelratoWorkspaceUiPolicy.HideTechnicalColumn(column)
+            If SilaWorkspaceUiPolicy.IsTechnicalFieldName(column.FieldName) Then
+                SilaWorkspaceUiPolicy.HideTechnicalColumn(column)
                 Continue For
             End If
 
@@ -457,7 +457,7 @@ Public Class UcWorkspaceInventoryDashboard
         If Not String.IsNullOrWhiteSpace(sectionError) Then
             _trendRows = New DataTable()
             _trendBinding = binding
-            VelratoWorkspaceChartBinder.Clear(chartInventory)
+            SilaWorkspaceChartBinder.Clear(chartInventory)
             lblChartTitle.Text = sectionError
             Return
         End If
@@ -480,14 +480,14 @@ Public Class UcWorkspaceInventoryDashboard
 
         Dim incomingName = If(_analysisDimension = SilaInventoryAnalysisDimension.IncomingOutgoingDaily, "حركات الوارد",
                              If(_analysisDimension = SilaInventoryAnalysisDimension.StockValueByStore, "قيمة المخزون", "عدد البنود"))
-        Dim seriesBindings As New List(Of VelratoWorkspaceChartSeriesBinding) From {
-            New VelratoWorkspaceChartSeriesBinding() With {
+        Dim seriesBindings As New List(Of SilaWorkspaceChartSeriesBinding) From {
+            New SilaWorkspaceChartSeriesBinding() With {
                 .Series = seriesIncoming,
                 .ArgumentMember = binding.ArgumentMember,
                 .ValueMember = binding.ValueMember,
                 .DisplayName = incomingName
             },
-            New VelratoWorkspaceChartSeriesBinding() With {
+            New SilaWorkspaceChartSeriesBinding() With {
                 .Series = seriesOutgoing,
                 .ArgumentMember = binding.ArgumentMember,
                 .ValueMember = "OutgoingMovementCount",
@@ -498,7 +498,7 @@ Public Class UcWorkspaceInventoryDashboard
         Dim chartError As String = Nothing
         ' If binding fails, the chart title shows the failure message instead of the section
         ' title.
-        If Not VelratoWorkspaceChartBinder.BindSeries(chartInventory, table, binding, seriesBindings, chartError) Then
+        If Not SilaWorkspaceChartBinder.BindSeries(chartInventory, table, binding, seriesBindings, chartError) Then
             lblChartTitle.Text = If(String.IsNullOrWhiteSpace(chartError), "تعذر تحميل الرسم", chartError)
         End If
         ' The series views were just replaced with new objects, so the theme runs again to
@@ -545,7 +545,7 @@ Public Class UcWorkspaceInventoryDashboard
         If _accessState = SilaWorkspaceDashboardAccessState.Denied Then Return
 
         ' زر تحديث هو الدخول الصادق الوحيد لتخطي الكاش.
-        VelratoWorkspaceAnalyticsSnapshotCache.InvalidateAll()
+        SilaWorkspaceAnalyticsSnapshotCache.InvalidateAll()
         ' Unlike a date or store change, the drilldown is left as it is.
         RaiseEvent ReloadRequested(False)
     End Sub
@@ -554,7 +554,7 @@ Public Class UcWorkspaceInventoryDashboard
         If _accessState = SilaWorkspaceDashboardAccessState.Denied Then Return
 
         ' زر إعادة المحاولة مسار إرادي لا يجب أن يعيد رسائل الفشل السابقة من الكاش.
-        VelratoWorkspaceAnalyticsSnapshotCache.InvalidateAll()
+        SilaWorkspaceAnalyticsSnapshotCache.InvalidateAll()
         RaiseEvent ReloadRequested(False)
     End Sub
 

@@ -83,7 +83,7 @@ Public Class UcWorkspaceModuleDashboard
 
     Private Sub ApplyMetricStripLayout()
         ' The items are passed in slot order, matching the card arrays used in BindMetrics.
-        SilaWorkspaceMetricStripLayoutPolicy.Apply(
+        VelratoWorkspaceMetricStripLayoutPolicy.Apply(
             kpiTable,
             kpiFlowGroup,
             {layoutMetric1, layoutMetric2, layoutMetric3, layoutMetric4, layoutMetric5, layoutMetric6})
@@ -98,52 +98,52 @@ Public Class UcWorkspaceModuleDashboard
             Return
         End If
 
-        Dim surface = SilaWorkspaceThemeHelper.ControlColor
-        Dim contentSurface = SilaWorkspaceThemeHelper.WindowColor
-        Dim textColor = SilaWorkspaceThemeHelper.GetTextColor(contentSurface)
-        Dim mutedTextColor = SilaWorkspaceThemeHelper.GetMutedTextColor(contentSurface)
+        Dim surface = VelratoWorkspaceThemeHelper.ControlColor
+        Dim contentSurface = VelratoWorkspaceThemeHelper.WindowColor
+        Dim textColor = VelratoWorkspaceThemeHelper.GetTextColor(contentSurface)
+        Dim mutedTextColor = VelratoWorkspaceThemeHelper.GetMutedTextColor(contentSurface)
 
         If _firstLoad IsNot Nothing Then
-            _firstLoad.ApplyTheme(surface, SilaWorkspaceThemeHelper.GetTextColor(surface))
+            _firstLoad.ApplyTheme(surface, VelratoWorkspaceThemeHelper.GetTextColor(surface))
         End If
         Appearance.BackColor = surface
         Appearance.Options.UseBackColor = True
-        SilaWorkspaceThemeHelper.ApplyPanel(pnlTop, True, False)
-        SilaWorkspaceThemeHelper.ApplyPanel(pnlDrilldown, True, False)
-        SilaWorkspaceThemeHelper.ApplyPanel(pnlChart, True, True)
-        SilaWorkspaceThemeHelper.ApplyPanel(pnlAlerts, True, True)
-        SilaWorkspaceThemeHelper.ApplyPanel(pnlDetails, True, True)
-        SilaWorkspaceThemeHelper.ApplyPanel(pnlPager, True, False)
+        VelratoWorkspaceThemeHelper.ApplyPanel(pnlTop, True, False)
+        VelratoWorkspaceThemeHelper.ApplyPanel(pnlDrilldown, True, False)
+        VelratoWorkspaceThemeHelper.ApplyPanel(pnlChart, True, True)
+        VelratoWorkspaceThemeHelper.ApplyPanel(pnlAlerts, True, True)
+        VelratoWorkspaceThemeHelper.ApplyPanel(pnlDetails, True, True)
+        VelratoWorkspaceThemeHelper.ApplyPanel(pnlPager, True, False)
 
         ' Dark themes get a stronger warning tint factor (0.22 instead of 0.1) on the content
         ' surface.
-        pnlError.Appearance.BackColor = SilaWorkspaceThemeHelper.Blend(contentSurface, SilaWorkspaceThemeHelper.WarningColor, If(SilaWorkspaceThemeHelper.IsDarkTheme, 0.22F, 0.1F))
+        pnlError.Appearance.BackColor = VelratoWorkspaceThemeHelper.Blend(contentSurface, VelratoWorkspaceThemeHelper.WarningColor, If(VelratoWorkspaceThemeHelper.IsDarkTheme, 0.22F, 0.1F))
         pnlError.Appearance.Options.UseBackColor = True
-        lblError.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetAccentTextColor(pnlError.Appearance.BackColor, SilaWorkspaceThemeHelper.WarningColor)
-        lblActiveDrilldown.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetAccentTextColor(contentSurface, SilaWorkspaceThemeHelper.PrimaryColor)
+        lblError.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetAccentTextColor(pnlError.Appearance.BackColor, VelratoWorkspaceThemeHelper.WarningColor)
+        lblActiveDrilldown.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetAccentTextColor(contentSurface, VelratoWorkspaceThemeHelper.PrimaryColor)
         kpiTable.Appearance.Control.BackColor = surface
         kpiTable.Appearance.Control.Options.UseBackColor = True
         flowPager.BackColor = contentSurface
         ' Titles and empty labels take their colors from their parent's actual surface, not from
         ' contentSurface.
-        lblChartTitle.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetTextColor(SilaWorkspaceThemeHelper.GetSurfaceColor(lblChartTitle.Parent))
-        lblAlertsTitle.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetTextColor(SilaWorkspaceThemeHelper.GetSurfaceColor(lblAlertsTitle.Parent))
-        lblDetailsTitle.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetTextColor(SilaWorkspaceThemeHelper.GetSurfaceColor(lblDetailsTitle.Parent))
-        lblChartEmpty.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetMutedTextColor(SilaWorkspaceThemeHelper.GetSurfaceColor(lblChartEmpty.Parent))
-        lblAlertsEmpty.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetMutedTextColor(SilaWorkspaceThemeHelper.GetSurfaceColor(lblAlertsEmpty.Parent))
-        lblEmpty.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetMutedTextColor(SilaWorkspaceThemeHelper.GetSurfaceColor(lblEmpty.Parent))
+        lblChartTitle.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetTextColor(VelratoWorkspaceThemeHelper.GetSurfaceColor(lblChartTitle.Parent))
+        lblAlertsTitle.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetTextColor(VelratoWorkspaceThemeHelper.GetSurfaceColor(lblAlertsTitle.Parent))
+        lblDetailsTitle.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetTextColor(VelratoWorkspaceThemeHelper.GetSurfaceColor(lblDetailsTitle.Parent))
+        lblChartEmpty.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetMutedTextColor(VelratoWorkspaceThemeHelper.GetSurfaceColor(lblChartEmpty.Parent))
+        lblAlertsEmpty.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetMutedTextColor(VelratoWorkspaceThemeHelper.GetSurfaceColor(lblAlertsEmpty.Parent))
+        lblEmpty.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetMutedTextColor(VelratoWorkspaceThemeHelper.GetSurfaceColor(lblEmpty.Parent))
         lblRowsInfo.Appearance.ForeColor = mutedTextColor
         lblPageInfo.Appearance.ForeColor = textColor
 
-        SilaWorkspaceThemeHelper.ApplyChart(chartSummary)
+        VelratoWorkspaceThemeHelper.ApplyChart(chartSummary)
         For Each card In {pnlMetric1, pnlMetric2, pnlMetric3, pnlMetric4, pnlMetric5, pnlMetric6}
             card.ApplyWorkspaceTheme()
         Next
-        SilaWorkspaceThemeHelper.ApplyGrid(gvAlerts)
-        SilaWorkspaceThemeHelper.ApplyGrid(gvDetails)
+        VelratoWorkspaceThemeHelper.ApplyGrid(gvAlerts)
+        VelratoWorkspaceThemeHelper.ApplyGrid(gvDetails)
         If chartSummary.Series.Count > 0 Then
             ' This overrides the designer's fixed series color with the theme's primary color.
-            SilaWorkspaceThemeHelper.ApplySeriesColor(chartSummary.Series(0), SilaWorkspaceThemeHelper.PrimaryColor)
+            VelratoWorkspaceThemeHelper.ApplySeriesColor(chartSummary.Series(0), VelratoWorkspaceThemeHelper.PrimaryColor)
         End If
         Invalidate(True)
     End Sub
@@ -189,7 +189,7 @@ Public Class UcWorkspaceModuleDashboard
     Public Sub InitializeDashboard(title As String, accentColor As Color, canViewAmounts As Boolean) Implements ISilaWorkspaceDashboardView.InitializeDashboard
         _canViewAmounts = canViewAmounts
         OnAmountsVisibilityChanged(canViewAmounts)
-        Dim defaultDateRange = SilaWorkspaceDateRangeHelper.CurrentWeek()
+        Dim defaultDateRange = VelratoWorkspaceDateRangeHelper.CurrentWeek()
         workspaceFilterBar.SetDateRange(defaultDateRange.FromDate, defaultDateRange.ToDate, defaultDateRange.PeriodKey)
         _committedDateRangeSelection = workspaceFilterBar.CurrentDateRangeSelection
         workspaceFilterBar.ApplyCapabilities(New SilaWorkspaceDashboardCapabilities With {
@@ -198,7 +198,7 @@ Public Class UcWorkspaceModuleDashboard
         })
         ' Resetting the flag lets the first-load placeholder show again after re-initialization.
         _hasBoundAnalyticsContent = False
-        If SilaWorkspacePerformanceOptions.AutoLoadAnalytics Then
+        If VelratoWorkspacePerformanceOptions.AutoLoadAnalytics Then
             ShowFirstLoadPreparing()
         Else
             ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")

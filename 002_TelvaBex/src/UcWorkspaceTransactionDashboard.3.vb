@@ -10,62 +10,62 @@ Partial Public Class UcWorkspaceTransactionDashboard
     Private Sub ApplyWorkspaceTheme()
         If IsDisposed OrElse Disposing Then Return
 
-        Dim surfaceColor = SilaWorkspaceThemeHelper.ControlColor
-        Dim windowColor = SilaWorkspaceThemeHelper.WindowColor
-        Dim textColor = SilaWorkspaceThemeHelper.GetTextColor(windowColor)
-        Dim mutedColor = SilaWorkspaceThemeHelper.GetMutedTextColor(windowColor)
+        Dim surfaceColor = VelratoWorkspaceThemeHelper.ControlColor
+        Dim windowColor = VelratoWorkspaceThemeHelper.WindowColor
+        Dim textColor = VelratoWorkspaceThemeHelper.GetTextColor(windowColor)
+        Dim mutedColor = VelratoWorkspaceThemeHelper.GetMutedTextColor(windowColor)
 
         ' The null-conditional lets theming run when _firstLoad has not been set.
-        _firstLoad?.ApplyTheme(surfaceColor, SilaWorkspaceThemeHelper.GetTextColor(surfaceColor))
+        _firstLoad?.ApplyTheme(surfaceColor, VelratoWorkspaceThemeHelper.GetTextColor(surfaceColor))
         Appearance.BackColor = surfaceColor
         Appearance.Options.UseBackColor = True
 
-        SilaWorkspaceThemeHelper.ApplyPanel(pnlFilters, True, False)
-        SilaWorkspaceThemeHelper.ApplyPanel(pnlChart, True, True)
-        SilaWorkspaceThemeHelper.ApplyPanel(pnlTopAccounts, True, True)
-        SilaWorkspaceThemeHelper.ApplyPanel(pnlMovement, True, True)
-        SilaWorkspaceThemeHelper.ApplyPanel(pnlMovementHeader, True, False)
-        SilaWorkspaceThemeHelper.ApplyPanel(pnlPager, True, False)
-        SilaWorkspaceThemeHelper.ApplyPanel(pnlDrilldown, True, False)
+        VelratoWorkspaceThemeHelper.ApplyPanel(pnlFilters, True, False)
+        VelratoWorkspaceThemeHelper.ApplyPanel(pnlChart, True, True)
+        VelratoWorkspaceThemeHelper.ApplyPanel(pnlTopAccounts, True, True)
+        VelratoWorkspaceThemeHelper.ApplyPanel(pnlMovement, True, True)
+        VelratoWorkspaceThemeHelper.ApplyPanel(pnlMovementHeader, True, False)
+        VelratoWorkspaceThemeHelper.ApplyPanel(pnlPager, True, False)
+        VelratoWorkspaceThemeHelper.ApplyPanel(pnlDrilldown, True, False)
         ' Warning color is blended into the window color at 22% on dark themes and 10% on light
         ' ones, so the error strip stays readable on both.
-        pnlError.Appearance.BackColor = SilaWorkspaceThemeHelper.Blend(windowColor, SilaWorkspaceThemeHelper.WarningColor, If(SilaWorkspaceThemeHelper.IsDarkTheme, 0.22F, 0.1F))
+        pnlError.Appearance.BackColor = VelratoWorkspaceThemeHelper.Blend(windowColor, VelratoWorkspaceThemeHelper.WarningColor, If(VelratoWorkspaceThemeHelper.IsDarkTheme, 0.22F, 0.1F))
         pnlError.Appearance.Options.UseBackColor = True
 
         ' Reads the blended back color set just above, so it must stay after that assignment.
-        lblError.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetAccentTextColor(pnlError.Appearance.BackColor, SilaWorkspaceThemeHelper.WarningColor)
-        lblActiveDrilldown.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetAccentTextColor(windowColor, SilaWorkspaceThemeHelper.PrimaryColor)
+        lblError.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetAccentTextColor(pnlError.Appearance.BackColor, VelratoWorkspaceThemeHelper.WarningColor)
+        lblActiveDrilldown.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetAccentTextColor(windowColor, VelratoWorkspaceThemeHelper.PrimaryColor)
 
         kpiTable.Appearance.Control.BackColor = surfaceColor
         kpiTable.Appearance.Control.Options.UseBackColor = True
         analyticsTable.Appearance.BackColor = surfaceColor
         analyticsTable.Appearance.Options.UseBackColor = True
         pnlAccountAnalysisSelector.BackColor = windowColor
-        pnlAccountAnalysisSelector.ForeColor = SilaWorkspaceThemeHelper.GetTextColor(windowColor)
+        pnlAccountAnalysisSelector.ForeColor = VelratoWorkspaceThemeHelper.GetTextColor(windowColor)
         pagerTable.Appearance.BackColor = windowColor
         pagerTable.Appearance.Options.UseBackColor = True
         flowPager.BackColor = windowColor
         ' Title colors come from each parent's surface color, so the ApplyPanel calls above must
         ' run first.
-        lblChartTitle.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetTextColor(SilaWorkspaceThemeHelper.GetSurfaceColor(lblChartTitle.Parent))
-        lblTopAccountsTitle.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetTextColor(SilaWorkspaceThemeHelper.GetSurfaceColor(lblTopAccountsTitle.Parent))
-        lblSecondaryAccountsTitle.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetTextColor(SilaWorkspaceThemeHelper.GetSurfaceColor(lblSecondaryAccountsTitle.Parent))
-        lblMovementTitle.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetTextColor(SilaWorkspaceThemeHelper.GetSurfaceColor(lblMovementTitle.Parent))
+        lblChartTitle.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetTextColor(VelratoWorkspaceThemeHelper.GetSurfaceColor(lblChartTitle.Parent))
+        lblTopAccountsTitle.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetTextColor(VelratoWorkspaceThemeHelper.GetSurfaceColor(lblTopAccountsTitle.Parent))
+        lblSecondaryAccountsTitle.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetTextColor(VelratoWorkspaceThemeHelper.GetSurfaceColor(lblSecondaryAccountsTitle.Parent))
+        lblMovementTitle.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetTextColor(VelratoWorkspaceThemeHelper.GetSurfaceColor(lblMovementTitle.Parent))
         lblRowsInfo.Appearance.ForeColor = mutedColor
         lblPageInfo.Appearance.ForeColor = textColor
 
-        SilaWorkspaceThemeHelper.ApplyChart(chartTrend)
+        VelratoWorkspaceThemeHelper.ApplyChart(chartTrend)
         For Each card In New UcSilaWorkspaceMetricCard() {pnlMetric1, pnlMetric2, pnlMetric3, pnlMetric4, pnlMetric5, pnlMetric6}
             card.ApplyWorkspaceTheme()
         Next
-        SilaWorkspaceThemeHelper.ApplyGrid(gvTopAccounts)
-        SilaWorkspaceThemeHelper.ApplyGrid(gvSecondaryAccounts)
-        SilaWorkspaceThemeHelper.ApplyGrid(gvMovement)
+        VelratoWorkspaceThemeHelper.ApplyGrid(gvTopAccounts)
+        VelratoWorkspaceThemeHelper.ApplyGrid(gvSecondaryAccounts)
+        VelratoWorkspaceThemeHelper.ApplyGrid(gvMovement)
 
         ' The trend chart may have no series, for example after Clear, so recoloring is skipped
         ' then.
         If chartTrend.Series.Count > 0 Then
-            SilaWorkspaceThemeHelper.ApplySeriesColor(chartTrend.Series(0), SilaWorkspaceThemeHelper.PrimaryColor)
+            VelratoWorkspaceThemeHelper.ApplySeriesColor(chartTrend.Series(0), VelratoWorkspaceThemeHelper.PrimaryColor)
         End If
 
         ' Passing True repaints child controls as well.
@@ -92,7 +92,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
         _mode = mode
         _canViewAmounts = canViewAmounts
 
-        Dim defaultRange = SilaWorkspaceDateRangeHelper.CurrentWeek(Nothing)
+        Dim defaultRange = VelratoWorkspaceDateRangeHelper.CurrentWeek(Nothing)
         workspaceFilterBar.SetDateRange(defaultRange.FromDate, defaultRange.ToDate, defaultRange.PeriodKey)
         ' Captured after SetDateRange so the default week is the committed range that queries use
         ' until another one is committed.
@@ -127,7 +127,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
         _hasBoundAnalyticsContent = False
         ' With auto-load off, the control waits for an explicit refresh instead of showing the
         ' preparing state.
-        If SilaWorkspacePerformanceOptions.AutoLoadAnalytics Then
+        If VelratoWorkspacePerformanceOptions.AutoLoadAnalytics Then
             ShowFirstLoadPreparing()
         Else
             ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
@@ -384,7 +384,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
             SilaWorkspaceChartBinder.Clear(chartTrend)
         End If
         Dim trendSeries As DevExpress.XtraCharts.Series = Nothing
-        If trendReady Then trendSeries = SilaWorkspaceChartPresentation.SelectSeries(chartTrend, trendBinding)
+        If trendReady Then trendSeries = VelratoWorkspaceChartPresentation.SelectSeries(chartTrend, trendBinding)
         If trendSeries IsNot Nothing Then
             If trendReady Then
                 trendSeries.Name = trendBinding.ValueCaption

@@ -65,8 +65,8 @@ Partial Public Class UcWorkspaceTransactionDashboard
         For Each column As DevExpress.XtraGrid.Columns.GridColumn In gvMovement.Columns
             ' Technical fields are hidden before definitions are consulted, so no definition can
             ' expose them.
-            If VelratoWorkspaceUiPolicy.IsTechnicalFieldName(column.FieldName) Then
-                VelratoWorkspaceUiPolicy.HideTechnicalColumn(column)
+            If SilaWorkspaceUiPolicy.IsTechnicalFieldName(column.FieldName) Then
+                SilaWorkspaceUiPolicy.HideTechnicalColumn(column)
                 Continue For
             End If
 
@@ -279,12 +279,12 @@ Partial Public Class UcWorkspaceTransactionDashboard
 
     Private Sub workspaceFilterBar_RefreshRequested() Handles workspaceFilterBar.RefreshRequested
         ' Clears all cached snapshots so the reload fetches fresh data. The current page is kept.
-        VelratoWorkspaceAnalyticsSnapshotCache.InvalidateAll()
+        SilaWorkspaceAnalyticsSnapshotCache.InvalidateAll()
         RaiseReload(False)
     End Sub
 
     Private Sub btnErrorRetry_Click(sender As Object, e As EventArgs) Handles btnErrorRetry.Click
-        VelratoWorkspaceAnalyticsSnapshotCache.InvalidateAll()
+        SilaWorkspaceAnalyticsSnapshotCache.InvalidateAll()
         RaiseReload(False)
     End Sub
 

@@ -54,7 +54,7 @@ Public Class UcWorkspaceTransactionDashboardHost
     End Sub
 
     Private Sub ApplyWorkspaceTheme()
-        Dim controlColor = SilaWorkspaceThemeHelper.ControlColor
+        Dim controlColor = VelratoWorkspaceThemeHelper.ControlColor
         Appearance.BackColor = controlColor
         Appearance.Options.UseBackColor = True
         pageInvoices.BackColor = controlColor
@@ -295,7 +295,7 @@ Public Class UcWorkspaceTransactionDashboardHost
                 .PeriodKey = _pendingSelection.PeriodKey
             }
         End If
-        Return SilaWorkspaceDateRangeHelper.CurrentWeek(Nothing)
+        Return VelratoWorkspaceDateRangeHelper.CurrentWeek(Nothing)
     End Function
 
     Private ReadOnly Property ActiveView() As UcWorkspaceTransactionDashboard

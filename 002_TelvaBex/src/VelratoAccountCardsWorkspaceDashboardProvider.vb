@@ -255,7 +255,7 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
         If proof Is Nothing OrElse proof.Request Is Nothing OrElse
            Not proof.Request.IsAvailable OrElse
            CurrentBalanceCost() <> proof.Request.CostCenterID.GetValueOrDefault() OrElse
-           Not VelratoScopedAccountBalance.AreRegisterBalancesLocallyCurrent(proof) Then
+           Not SilaScopedAccountBalance.AreRegisterBalancesLocallyCurrent(proof) Then
             Return False
         End If
 
@@ -273,7 +273,7 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
         cancellationToken As CancellationToken _
     ) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
 
-        Dim schemaCapabilities = Await VelratoAccountCardsSchemaCapabilitiesCache.GetAsync(
+        Dim schemaCapabilities = Await SilaAccountCardsSchemaCapabilitiesCache.GetAsync(
             cancellationToken)
 
         ' A missing ShowHideTree reads as 1, so hidden accounts count by default. When it is off,
@@ -493,7 +493,7 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
                context.DataScope.UserNo = viewerNumber AndAlso
                (balanceCost = 0 OrElse context.DataScope.TreeCostID = balanceCost))
 
-        Dim schemaCapabilities = Await VelratoAccountCardsSchemaCapabilitiesCache.GetAsync(
+        Dim schemaCapabilities = Await SilaAccountCardsSchemaCapabilitiesCache.GetAsync(
             cancellationToken)
         Dim showHidden As Boolean =
             ReadUserValue("ShowHideTree", 1D) <> 0D
@@ -610,7 +610,7 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
         End If
         If balanceRecordIds.Length = 0 Then Return page
         Try
-            Dim proof = Await VelratoScopedAccountBalance.ReadRegisterBalancesAsync(
+            Dim proof = Await SilaScopedAccountBalance.ReadRegisterBalancesAsync(
                 sourceCompany,
                 balanceRecordIds,
                 sourceBranchID,
@@ -623,7 +623,7 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
             If proof.Request Is Nothing OrElse Not proof.Request.IsAvailable OrElse
                balanceCost <> CurrentBalanceCost() OrElse
                multiCurrency <> CBool(TelvaBexModule.IsSysMultiCurr) OrElse
-               Not VelratoScopedAccountBalance.AreRegisterBalancesLocallyCurrent(proof) Then
+               Not SilaScopedAccountBalance.AreRegisterBalancesLocallyCurrent(proof) Then
                 Return page
             End If
             If multiCurrency Then
@@ -631,7 +631,7 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
                     IReadOnlyList(Of SilaScopedAccountCurrencyLine))
                 For Each entry In proof.CurrencyLines
                     lockedLines.Add(entry.Key,
-                        VelratoAccountBalanceCellPainter.VisualLines(
+                        SilaAccountBalanceCellPainter.VisualLines(
                             entry.Value, sourceBranchID))
                 Next
                 ' The currency lines are stored before the proof. A reader that finds the proof

@@ -144,9 +144,9 @@ Friend Class VelratoAccountEditorForm
         ' or when the parent is the account set in TreeID_Employee.
         XtraTabPageEmp.PageVisible = Not _chart AndAlso (ForceEmployeeTab OrElse String.Equals(CardPermission, "BarEmployee", StringComparison.Ordinal) OrElse (TreeDr IsNot Nothing AndAlso TempParentTreeID > 0 AndAlso TempParentTreeID = CLng([OBJ].ToDec(TreeDr("TreeID_Employee"), Nothing))))
         ShowAllTree.Visible = False ' واجهة الحساب دائماً تضم جميع الحسابات
-        If _chart AndAlso VelratoSubLedgerDisplay.IsEnabledCached() Then
+        If _chart AndAlso SilaSubLedgerDisplay.IsEnabledCached() Then
             Try
-                _analyticControls = VelratoSubLedgerControlService.LoadControls([OBJ].SQLconn.ConnectionString)
+                _analyticControls = SilaSubLedgerControlService.LoadControls([OBJ].SQLconn.ConnectionString)
             Catch ex As Exception
                 VelratoFailureDiagnostics.Capture(ex, "AccountEditors.AnalyticControls", "", Nothing)
             End Try
@@ -282,7 +282,7 @@ Friend Class VelratoAccountEditorForm
         AddHandler chart.MoveActivity.ItemClick, Sub() RunForFocused(AddressOf MoveAccount)
         AddHandler chart.DeleteItem.ItemClick, Sub() RunForFocused(AddressOf DeleteAccount)
         AddHandler chart.ExportItem.ItemClick, Sub() ExportExcel()
-        AddHandler chart.LegacyItem.ItemClick, Sub() VelratoAccountScreens.OpenLegacyForSupport(Me)
+        AddHandler chart.LegacyItem.ItemClick, Sub() SilaAccountScreens.OpenLegacyForSupport(Me)
         AddHandler chart.MoreActions.Click, Sub() ShowCommandMenu(chart.MoreAccountCommands, chart.MoreActions)
         AddHandler chart.MoreAccountCommands.BeforePopup, Sub() UpdateChartCommands(chart)
         AddHandler chart.AccountRecordCommands.BeforePopup, Sub() UpdateChartCommands(chart)
@@ -422,7 +422,7 @@ Friend Class VelratoAccountEditorForm
 
             Try
                 If Not AccountIsInCostScope(
-                    VelratoAccountCardService.LoadAccount(
+                    SilaAccountCardService.LoadAccount(
                         [OBJ].SQLconn.ConnectionString,
                         targetParentId,
                         UserCan("ShowHideTree"))) Then
@@ -575,7 +575,7 @@ Friend Class VelratoAccountEditorForm
         End If
         Try
             If Not AccountIsInCostScope(
-                VelratoAccountCardService.LoadAccount([OBJ].SQLconn.ConnectionString, id, UserCan("ShowHideTree"))) Then
+                SilaAccountCardService.LoadAccount([OBJ].SQLconn.ConnectionString, id, UserCan("ShowHideTree"))) Then
 
                 Warn("الحساب غير متاح في النطاق الحالي.")
                 Return
@@ -975,7 +975,7 @@ Friend Class VelratoAccountEditorForm
         Dim focusedID As Long = FocusedAccountId()
         Dim data As DataTable
         Try
-            data = VelratoAccountCardService.LoadList([OBJ].SQLconn.ConnectionString, request)
+            data = SilaAccountCardService.LoadList([OBJ].SQLconn.ConnectionString, request)
             If _analyticControls.Count > 0 Then
                 ' Family membership is captured before ApplyAnalyticScope removes hidden party
                 ' rows from the same table.
@@ -1043,11 +1043,11 @@ Friend Class VelratoAccountEditorForm
     Private Sub ApplyAnalyticScope(data As DataTable, chartType As Integer)
         Dim connectionString As String = [OBJ].SQLconn.ConnectionString
         Dim partyCounts As Dictionary(Of Long, Integer) =
-            VelratoSubLedgerControlService.LoadPartyCounts(
+            SilaSubLedgerControlService.LoadPartyCounts(
                 connectionString, _analyticControls, chartType)
         Dim hiddenNodes As HashSet(Of Long) =
             If(ShowSubLedgerParties.Checked, Nothing,
-               VelratoSubLedgerControlService.LoadHiddenNodeIds(connectionString))
+               SilaSubLedgerControlService.LoadHiddenNodeIds(connectionString))
         If Not data.Columns.Contains("SubLedgerBadge") Then
             data.Columns.Add("SubLedgerBadge", GetType(String))
         End If
@@ -1067,7 +1067,7 @@ Friend Class VelratoAccountEditorForm
                     ' A control account with no entry in partyCounts shows a count of 0.
                     partyCounts.TryGetValue(treeID, partyCount)
                     row("SubLedgerBadge") =
-                        "حساب إجمالي — " & VelratoSubLedgerControlService.PartyTypeCaption(control.PartyType) &
+                        "حساب إجمالي — " & SilaSubLedgerControlService.PartyTypeCaption(control.PartyType) &
                         " (حسابات تحليلية: " & partyCount.ToString("n0") & ")"
                 End If
             End If
@@ -1141,7 +1141,7 @@ Friend Class VelratoAccountEditorForm
         End If
         Dim parent As DataRow
         Try
-            parent = VelratoAccountCardService.LoadAccount([OBJ].SQLconn.ConnectionString, parentId, UserCan("ShowHideTree"))
+            parent = SilaAccountCardService.LoadAccount([OBJ].SQLconn.ConnectionString, parentId, UserCan("ShowHideTree"))
             ' A parent that cannot be read blocks the draft. In the chart view, the parent must
             ' also be in the current cost-center scope.
             If parentId > 0 AndAlso (parent Is Nothing OrElse (_chart AndAlso Not AccountIsInCostScope(parent))) Then
@@ -1214,7 +1214,7 @@ Friend Class VelratoAccountEditorForm
             Dim parentId As Long = If(TempParentTreeID > 0, TempParentTreeID, CLng([OBJ].ToDec(TreeParentID.Text, Nothing)))
             Dim selectedId As Long = If(_chart, FocusedAccountId(), parentId)
             Dim parent As DataRow =
-                VelratoAccountCardService.LoadAccount([OBJ].SQLconn.ConnectionString, selectedId,
+                SilaAccountCardService.LoadAccount([OBJ].SQLconn.ConnectionString, selectedId,
                                               UserCan("ShowHideTree"))
             If selectedId > 0 AndAlso (parent Is Nothing OrElse (_chart AndAlso Not AccountIsInCostScope(parent))) Then
                 Warn("الحساب الرئيسي غير متاح في النطاق الحالي.") : Return
@@ -1342,7 +1342,7 @@ Friend Class VelratoAccountEditorForm
         ' Only the number fields of the open card are refreshed from the database, so other
         ' unsaved edits in the card stay.
         If currentId <= 0 OrElse Not SameEditorContext() Then Return
-        Dim row As DataRow = VelratoAccountCardService.LoadAccount(
+        Dim row As DataRow = SilaAccountCardService.LoadAccount(
                 [OBJ].SQLconn.ConnectionString, currentId, UserCan("ShowHideTree"))
         If AccountIsInCostScope(row) Then
             SetEditorValue(TreeNum, row("TreeNum"))
@@ -1371,7 +1371,7 @@ Friend Class VelratoAccountEditorForm
         End If
         ' Seeded accounts may be refused in a branch database. Id 0 and the main database skip
         ' that check.
-        Return seededId <= 0 OrElse Not VelratoBranchMode.IsBranchDatabase OrElse Not VelratoBranchMode.RefuseSeededCard(Me, VelratoBranchCard.Account, seededId)
+        Return seededId <= 0 OrElse Not VelratoBranchMode.IsBranchDatabase OrElse Not VelratoBranchMode.RefuseSeededCard(Me, SilaBranchCard.Account, seededId)
     End Function
 
     Private Function SupportsSettlement(treeId As Long) As Boolean
@@ -1500,14 +1500,14 @@ Friend Class VelratoAccountEditorForm
                 End If
             Next
 
-            saved = VelratoAccountCardService.Save([OBJ].SQLconn.ConnectionString, request)
+            saved = SilaAccountCardService.Save([OBJ].SQLconn.ConnectionString, request)
         Catch ex As Exception
             ' On failure, the status returns to edited so the unsaved changes stay marked.
             RecordStatus.ReportEdited()
             ReportFailure(ex, "تعذر حفظ الحساب.") : Return
         End Try
         SavedTreeID = saved
-        VelratoSecretAccount.AfterCardSaved(Me, saved)
+        SilaSecretAccount.AfterCardSaved(Me, saved)
         RecordStatus.ReportSaved(operation, "تم حفظ الحساب")
         ' Moving the parent's postings changes both balances, so both are recalculated.
         If movePreviousData Then
@@ -1606,7 +1606,7 @@ Friend Class VelratoAccountEditorForm
         Dim accountName As String = TreeName.Text
         Dim operation As SilaSaveStatusOperation = RecordStatus.BeginOperation()
         Try
-            VelratoAccountCardService.Delete([OBJ].SQLconn.ConnectionString, accountId, UserCan("ChDeleteHaraka"))
+            SilaAccountCardService.Delete([OBJ].SQLconn.ConnectionString, accountId, UserCan("ChDeleteHaraka"))
         Catch ex As Exception
             ReportFailure(ex, "تعذر حذف الحساب.") : Return
         End Try
@@ -1636,7 +1636,7 @@ Friend Class VelratoAccountEditorForm
             If XtraMessageBox.Show(Me, message, "نقل حركة حساب", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) <>
                DialogResult.Yes OrElse Not CheckWriteContext("ChEditHaraka", sourceID) OrElse Not CheckWriteContext("ChEditHaraka", targetID) Then Return
             Try
-                VelratoAccountCardService.Move([OBJ].SQLconn.ConnectionString, sourceID, targetID, UserCan("ChEditHaraka"))
+                SilaAccountCardService.Move([OBJ].SQLconn.ConnectionString, sourceID, targetID, UserCan("ChEditHaraka"))
             Catch ex As Exception
                 ReportFailure(ex, "تعذر نقل حركة الحساب.") : Return
             End Try
@@ -1675,14 +1675,14 @@ Friend Class VelratoAccountEditorForm
             Throw New InvalidOperationException("الحساب غير متاح في النطاق الحالي.")
         End If
         Dim row As DataRow =
-            VelratoAccountCardService.LoadAccount([OBJ].SQLconn.ConnectionString, recordId, UserCan("ShowHideTree"))
+            SilaAccountCardService.LoadAccount([OBJ].SQLconn.ConnectionString, recordId, UserCan("ShowHideTree"))
         If Not AccountIsInCostScope(row) Then
             Throw New InvalidOperationException("الحساب غير متاح في النطاق الحالي.")
         End If
         Dim parentId As Long = CLng([OBJ].ToDec(row("TreeParentID"), Nothing))
         ' The parent is read including hidden accounts, so a hidden parent's name still shows.
         Dim parent As DataRow =
-            VelratoAccountCardService.LoadAccount([OBJ].SQLconn.ConnectionString, parentId, True)
+            SilaAccountCardService.LoadAccount([OBJ].SQLconn.ConnectionString, parentId, True)
         _settlementAccount = SupportsSettlement(recordId)
         Using RecordStatus.BeginLoading()
             ResetClassification() : TreeList1.FocusedNode = node

@@ -11,7 +11,7 @@ Public NotInheritable Class VelratoAccountStatementWithItemsPdfExporter
             Dim report = BuildReport(statementRows, itemDetails, plan, logContext)
             If report Is Nothing OrElse report.Rows Is Nothing OrElse report.Rows.Count = 0 Then Return Nothing
 
-            Dim pdfResult = VelratoPdfResultExporter.Export(report, logContext)
+            Dim pdfResult = SilaPdfResultExporter.Export(report, logContext)
             If pdfResult IsNot Nothing Then
                 pdfResult.Title = report.Title
                 pdfResult.DocumentCaption = report.Caption
@@ -26,7 +26,7 @@ Public NotInheritable Class VelratoAccountStatementWithItemsPdfExporter
         Dim title = BuildTitle(plan)
         Dim report As New SilaGenericTableReport With {
             .Title = title,
-            .Caption = VelratoResultFormatter.BuildTelegramReportCaption(plan, title),
+            .Caption = SilaResultFormatter.BuildTelegramReportCaption(plan, title),
             .FileName = "account_statement_with_items.pdf",
             .ExecutedAt = DateTime.Now,
             .SourceRowCount = statementRows.Rows.Count,
@@ -52,7 +52,7 @@ Public NotInheritable Class VelratoAccountStatementWithItemsPdfExporter
             counter += 1
 
             Dim reportRow As New SilaGenericTableRow()
-            reportRow.Cells.Add(VelratoResultFormatter.FormatIdentifierValue(counter))
+            reportRow.Cells.Add(SilaResultFormatter.FormatIdentifierValue(counter))
             reportRow.Cells.Add(FormatValue(plan, "DocumentDateValue", ReadByCandidatesOrOrdinal(row, 0, "DocumentDate", "DocumentDateValue")))
             reportRow.Cells.Add(FormatValue(plan, "DocumentNoValue", ReadByCandidatesOrOrdinal(row, 1, "DocumentNo", "DocumentNoValue")))
             reportRow.Cells.Add(FormatValue(plan, "SortQaidDisplay", ReadByCandidatesOrOrdinal(row, 2, "QaidID", "SortQaidDisplay", "SortQaidNumeric")))
@@ -105,9 +105,9 @@ Public NotInheritable Class VelratoAccountStatementWithItemsPdfExporter
         row.Cells.Add(ReadText(detailRow, "AccountName"))
         row.Cells.Add(ReadText(detailRow, "UnitOrCar"))
         row.Cells.Add("  " & ReadText(detailRow, "ItemName"))
-        row.Cells.Add(VelratoResultFormatter.FormatQuantityValue(ReadObject(detailRow, "Quantity"), 3))
-        row.Cells.Add(VelratoResultFormatter.FormatMoneyValue(ReadObject(detailRow, "Price"), 3))
-        row.Cells.Add(VelratoResultFormatter.FormatMoneyValue(ReadObject(detailRow, "LineTotal"), 3))
+        row.Cells.Add(SilaResultFormatter.FormatQuantityValue(ReadObject(detailRow, "Quantity"), 3))
+        row.Cells.Add(SilaResultFormatter.FormatMoneyValue(ReadObject(detailRow, "Price"), 3))
+        row.Cells.Add(SilaResultFormatter.FormatMoneyValue(ReadObject(detailRow, "LineTotal"), 3))
         row.Cells.Add(ReadText(detailRow, "LineIndexte"))
         Return row
     End Function
@@ -124,7 +124,7 @@ Public NotInheritable Class VelratoAccountStatementWithItemsPdfExporter
             parameters.Add(New System.Data.SqlClient.SqlParameter("@dt" & index.ToString(Globalization.CultureInfo.InvariantCulture), invoiceKeys(index).Item2))
         Next
 
-        Dim detailTable = VelratoSqlExecutor.ExecuteLookup(sql, parameters, logContext)
+        Dim detailTable = SilaSqlExecutor.ExecuteLookup(sql, parameters, logContext)
         If detailTable Is Nothing Then Return result
 
         For Each detailRow As DataRow In detailTable.Rows
@@ -185,13 +185,13 @@ Public NotInheritable Class VelratoAccountStatementWithItemsPdfExporter
 
     Private Shared Function BuildLineIndexteExpression() As String
         Dim parts As New List(Of String)()
-        If VelratoRuntimeSchemaInspector.HasDatabaseColumn("TblFatora", "FatoraGridNote") Then
+        If SilaRuntimeSchemaInspector.HasDatabaseColumn("TblFatora", "FatoraGridNote") Then
             parts.Add("NULLIF(CONVERT(NVARCHAR(500), a.FatoraGridNote), N'')")
         End If
-        If VelratoRuntimeSchemaInspector.HasDatabaseColumn("TblFatoraHaraka", "Note") Then
+        If SilaRuntimeSchemaInspector.HasDatabaseColumn("TblFatoraHaraka", "Note") Then
             parts.Add("NULLIF(CONVERT(NVARCHAR(500), h.Note), N'')")
         End If
-        If VelratoRuntimeSchemaInspector.HasDatabaseColumn("TblFatoraHaraka", "ItemBayan") Then
+        If SilaRuntimeSchemaInspector.HasDatabaseColumn("TblFatoraHaraka", "ItemBayan") Then
             parts.Add("NULLIF(CONVERT(NVARCHAR(500), h.ItemBayan), N'')")
         End If
 
@@ -254,7 +254,7 @@ Public NotInheritable Class VelratoAccountStatementWithItemsPdfExporter
     End Function
 
     Private Shared Sub AddColumn(report As SilaGenericTableReport, fieldName As String, caption As String, alignment As String, width As Integer)
-        report.Columns.Add(New VelratoGenericTableColumn With {
+        report.Columns.Add(New SilaGenericTableColumn With {
             .FieldName = fieldName,
             .Caption = caption,
             .Alignment = alignment,
@@ -263,7 +263,7 @@ Public NotInheritable Class VelratoAccountStatementWithItemsPdfExporter
     End Sub
 
     Private Shared Function FormatValue(plan As SilaQueryPlan, columnName As String, value As Object) As String
-        Return VelratoResultFormatter.FormatCellValue(plan, columnName, value)
+        Return SilaResultFormatter.FormatCellValue(plan, columnName, value)
     End Function
 
     Private Shared Function ReadByCandidatesOrOrdinal(row As DataRow, ordinal As Integer, ParamArray candidates() As String) As Object
@@ -291,7 +291,7 @@ Public NotInheritable Class VelratoAccountStatementWithItemsPdfExporter
     Private Shared Function ReadText(row As DataRow, columnName As String) As String
         Dim value = ReadObject(row, columnName)
         If value Is Nothing OrElse value Is DBNull.Value Then Return ""
-        Return VelratoResultFormatter.NormalizeOutgoingText(Convert.ToString(value, Globalization.CultureInfo.InvariantCulture), Nothing).Trim()
+        Return SilaResultFormatter.NormalizeOutgoingText(Convert.ToString(value, Globalization.CultureInfo.InvariantCulture), Nothing).Trim()
     End Function
 
     Private Shared Function ReadInteger(row As DataRow, columnName As String) As Integer

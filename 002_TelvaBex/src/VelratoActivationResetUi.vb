@@ -14,7 +14,7 @@ Public NotInheritable Class VelratoActivationResetUi
         ' Captured once before asking, so the dialog wording and the suspend call use the same
         ' licence route.
         Dim work = VelratoActivationRuntime.CaptureLicenseWork()
-        Dim firstSentence = If(work.Route = VelratoLicenseRoute.Grouped,
+        Dim firstSentence = If(work.Route = SilaLicenseRoute.Grouped,
                         "سيُلغى أولاً تفعيل هذا الجهاز لهذه الشركة، وتبقى الأجهزة الأخرى في الاشتراك كما هي.",
                         "سيُمسح أولاً التفعيل من هذا الجهاز، دون حذف قواعد بيانات الشركات أو ملفات البرنامج.")
         Dim message = firstSentence &

@@ -7,7 +7,7 @@ Partial Public Module VelratoActivationRuntime
                 Return "تغيرت الشركة؛ أعد فتح شاشة التفعيل."
             End If
 
-            If work.Route = VelratoLicenseRoute.None Then
+            If work.Route = SilaLicenseRoute.None Then
                 Return If(PeekStoredActivation(), "توجد بيانات تفعيل محفوظة — اختر الشركة للتحقق.", "اختر الشركة أولًا، أو أدخل كود جهاز جديد.")
             End If
 
@@ -33,7 +33,7 @@ Partial Public Module VelratoActivationRuntime
             Dim allowEarlyActivation = _allowEarlyActivation
             ' On the grouped route, the billing start and early-activation flag come from the
             ' adopted device lease, overriding the module-level values.
-            If work.Route = VelratoLicenseRoute.Grouped AndAlso _groupedResult IsNot Nothing AndAlso _
+            If work.Route = SilaLicenseRoute.Grouped AndAlso _groupedResult IsNot Nothing AndAlso _
                _groupedResult.DeviceLease IsNot Nothing Then
                 billingStartsAtUtc = _groupedResult.DeviceLease.DeviceTerms.BillingStartsAtUtc
                 allowEarlyActivation = _groupedResult.DeviceLease.DeviceTerms.AllowEarlyActivation
@@ -295,7 +295,7 @@ Partial Public Module VelratoActivationRuntime
 
     Private Function StaleGroupedRefresh() As SilaLicenseRefreshResult
         Return SilaLicenseRefreshResult.FromStatus(
-            VelratoLicenseRefreshStatus.Inconclusive,
+            SilaLicenseRefreshStatus.Inconclusive,
             "STALE_CONTEXT", False, Nothing)
     End Function
 
@@ -340,7 +340,7 @@ Partial Public Module VelratoActivationRuntime
         ' denial, it reflects the cleared state.
         Dim result As New SilaLocalLicenseInitializationResult With {
             .LicenseWork = CaptureLicenseWork(),
-            .Status = If(allowed, VelratoLocalLicenseInitializationStatus.Activated, VelratoLocalLicenseInitializationStatus.Denied),
+            .Status = If(allowed, SilaLocalLicenseInitializationStatus.Activated, SilaLocalLicenseInitializationStatus.Denied),
             .Message = If(allowed, VelratoCloudRuntime.TrialCaption(Nothing), "")}
 
         If Not allowed Then

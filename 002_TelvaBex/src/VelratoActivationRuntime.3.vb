@@ -41,7 +41,7 @@ Partial Public Module VelratoActivationRuntime
         ' return, a network drop would clear a working grouped license below.
         If Not result.Allowed AndAlso IsTransientEvaluationStatus(result.Status) AndAlso IsPublishedGroupedLeaseUsable(work) Then
             LastRefreshResult = New SilaLicenseRefreshResult() With {
-                .Status = VelratoLicenseRefreshStatus.Inconclusive,
+                .Status = SilaLicenseRefreshStatus.Inconclusive,
                 .Message = GroupedMessage(result),
                 .ResultCode = result.Status,
                 .AuthorityKind = SilaLicenseAuthorityKind.Inconclusive,
@@ -91,7 +91,7 @@ Partial Public Module VelratoActivationRuntime
                      (result.Status.StartsWith("DENIED_", StringComparison.Ordinal) OrElse
                       result.Status = "SERVER_BINDING_MISSING")
         LastRefreshResult = New SilaLicenseRefreshResult() With {
-            .Status = If(result.Allowed, VelratoLicenseRefreshStatus.Healthy, If(denied, VelratoLicenseRefreshStatus.Denied, VelratoLicenseRefreshStatus.Error)),
+            .Status = If(result.Allowed, SilaLicenseRefreshStatus.Healthy, If(denied, SilaLicenseRefreshStatus.Denied, SilaLicenseRefreshStatus.Error)),
             .Message = GroupedMessage(result),
             .ResultCode = result.Status,
             .AuthorityKind = If(result.Allowed, SilaLicenseAuthorityKind.Cloud, If(denied, SilaLicenseAuthorityKind.ServerDenied, SilaLicenseAuthorityKind.Inconclusive)),
@@ -209,7 +209,7 @@ Partial Public Module VelratoActivationRuntime
             Dim work = CaptureLicenseWork()
             ' The current grouped root is saved only after the reconcile has run.
             If work.Context IsNot Nothing Then VelratoGroupedRootResolver.SaveCurrent(work.Context.Paths)
-            VelratoActivationLog.Note(If(work.Route = VelratoLicenseRoute.Grouped, "Grouped", "Standalone"), "Activate",
+            VelratoActivationLog.Note(If(work.Route = SilaLicenseRoute.Grouped, "Grouped", "Standalone"), "Activate",
                  If(result, "SELF_HEAL", "SELF_HEAL_PENDING"), Nothing)
             Return result
         Catch ex As Exception
@@ -222,27 +222,27 @@ Partial Public Module VelratoActivationRuntime
         ' or file access.
         If LicenseSession.UsingRememberedIdentity Then
             Return SilaLicenseRefreshResult.FromStatus(
-                VelratoLicenseRefreshStatus.Inconclusive,
+                SilaLicenseRefreshStatus.Inconclusive,
                 "التفعيل يحتاج الاتصال بالشركة. انتظر عودة الاتصال.", False, Nothing)
         End If
-        If work Is Nothing OrElse work.Route = VelratoLicenseRoute.None OrElse work.Route = VelratoLicenseRoute.Unknown Then
+        If work Is Nothing OrElse work.Route = SilaLicenseRoute.None OrElse work.Route = SilaLicenseRoute.Unknown Then
             Return SilaLicenseRefreshResult.FromStatus(
-                VelratoLicenseRefreshStatus.Inconclusive,
+                SilaLicenseRefreshStatus.Inconclusive,
                 "اختر الشركة ثم اضغط «أصلح هذا الجهاز».", False, Nothing)
         End If
         If Not IsLicenseWorkCurrent(work) Then Return StaleGroupedRefresh()
         ' This time is taken before the refresh and identity checks, so the reconcile receives the
         ' moment the repair began.
         Dim repairStartedUtc = DateTime.UtcNow
-        If VelratoDeviceIdentity.Current() Is Nothing Then
+        If SilaDeviceIdentity.Current() Is Nothing Then
             Dim identityError = SilaLicenseRefreshResult.FromStatus(
-                VelratoLicenseRefreshStatus.Error,
+                SilaLicenseRefreshStatus.Error,
                 "تعذر حفظ هوية الجهاز. انسخ تقرير الدعم وأرسله إلى alronor.", False, Nothing)
             identityError.LicenseWork = work
             Return identityError
         End If
         ' The legacy route repairs locally. Every other route performs a manual online refresh.
-        Dim result = If(work.Route = VelratoLicenseRoute.Legacy,
+        Dim result = If(work.Route = SilaLicenseRoute.Legacy,
                         RepairStandaloneIdentity(work),
                         TryRefreshLicenseOnline(SilaLicenseRefreshMode.Manual, 8, work))
         ' The work is checked again under the gate because the refresh ran outside it and the
@@ -255,9 +255,9 @@ Partial Public Module VelratoActivationRuntime
             ' Files are cleaned up only after a Healthy or Unchanged result whose authority is
             ' Cloud. For the grouped route, the stored grouped result must also be
             ' server-confirmed.
-            If (result.Status = VelratoLicenseRefreshStatus.Healthy OrElse result.Status = VelratoLicenseRefreshStatus.Unchanged) AndAlso
+            If (result.Status = SilaLicenseRefreshStatus.Healthy OrElse result.Status = SilaLicenseRefreshStatus.Unchanged) AndAlso
                result.AuthorityKind = SilaLicenseAuthorityKind.Cloud AndAlso
-               (work.Route <> VelratoLicenseRoute.Grouped OrElse (_groupedResult IsNot Nothing AndAlso _groupedResult.ServerConfirmed)) Then
+               (work.Route <> SilaLicenseRoute.Grouped OrElse (_groupedResult IsNot Nothing AndAlso _groupedResult.ServerConfirmed)) Then
                 Dim selfHealed = SelfHealAfterActivation(repairStartedUtc)
                 result.Message = If(selfHealed,
                     "تم التحقق من هوية الجهاز وإصلاح بيانات التفعيل.",

@@ -10,14 +10,14 @@ Partial Public Module VelratoActivationRuntime
             ' to force it. _lastLocalLicenseLoadFailed, set by that load, separates unreadable
             ' data from a device never activated.
             If Not _isLocalLicenseInitialized AndAlso Not LoadLocalLicense(True) Then
-                Dim status = If(_lastLocalLicenseLoadFailed, VelratoLocalLicenseInitializationStatus.LocalDataUnreadable, VelratoLocalLicenseInitializationStatus.ActivationRequired)
-                Return SilaLocalLicenseInitializationResult.FromStatus(status, If(status = VelratoLocalLicenseInitializationStatus.LocalDataUnreadable, "تعذر قراءة بيانات التفعيل على هذا الجهاز. أعد تشغيل البرنامج، وإن تكرر فتواصل مع سيلا.", "هذا الجهاز غير مفعّل. أدخل كود التفعيل للمتابعة."))
+                Dim status = If(_lastLocalLicenseLoadFailed, SilaLocalLicenseInitializationStatus.LocalDataUnreadable, SilaLocalLicenseInitializationStatus.ActivationRequired)
+                Return SilaLocalLicenseInitializationResult.FromStatus(status, If(status = SilaLocalLicenseInitializationStatus.LocalDataUnreadable, "تعذر قراءة بيانات التفعيل على هذا الجهاز. أعد تشغيل البرنامج، وإن تكرر فتواصل مع سيلا.", "هذا الجهاز غير مفعّل. أدخل كود التفعيل للمتابعة."))
             End If
             ' A load can succeed yet leave key, serial or type blank. The initialized flag is
             ' cleared so the next call reloads instead of trusting this state.
             If String.IsNullOrWhiteSpace(GlobalVariables.ActivationKeyCode) OrElse String.IsNullOrWhiteSpace(GlobalVariables.MachineSerial) OrElse String.IsNullOrWhiteSpace(GlobalVariables.ActivateionType) Then
                 _isLocalLicenseInitialized = False
-                Return SilaLocalLicenseInitializationResult.FromStatus(VelratoLocalLicenseInitializationStatus.ActivationRequired, "بيانات التفعيل على هذا الجهاز غير مكتملة. أدخل كود التفعيل للمتابعة.")
+                Return SilaLocalLicenseInitializationResult.FromStatus(SilaLocalLicenseInitializationStatus.ActivationRequired, "بيانات التفعيل على هذا الجهاز غير مكتملة. أدخل كود التفعيل للمتابعة.")
             End If
             ' Binding compares the stored MachineSerial with the live fingerprint.
             ' _localMachineProtected is passed through here, while the online refresh always
@@ -31,24 +31,24 @@ Partial Public Module VelratoActivationRuntime
                 ' Mismatch maps to DeviceMismatch and Unavailable to DeviceUnavailable. Any
                 ' other non-matched status needs an online check. Only DeviceMismatch gets the
                 ' other-device message, and the rest get the internet-required message.
-                Dim status = If(_localDeviceBindingStatus = SilaDeviceBindingStatus.Mismatch, VelratoLocalLicenseInitializationStatus.DeviceMismatch, If(_localDeviceBindingStatus = SilaDeviceBindingStatus.Unavailable, VelratoLocalLicenseInitializationStatus.DeviceUnavailable, VelratoLocalLicenseInitializationStatus.OnlineCheckRequired))
-                Return SilaLocalLicenseInitializationResult.FromStatus(status, If(status = VelratoLocalLicenseInitializationStatus.DeviceMismatch, "بيانات التفعيل المحفوظة تخص جهازًا آخر. أدخل كود التفعيل لتفعيل هذا الجهاز.", "يلزم الاتصال بالإنترنت للتحقق من هذا الجهاز."))
+                Dim status = If(_localDeviceBindingStatus = SilaDeviceBindingStatus.Mismatch, SilaLocalLicenseInitializationStatus.DeviceMismatch, If(_localDeviceBindingStatus = SilaDeviceBindingStatus.Unavailable, SilaLocalLicenseInitializationStatus.DeviceUnavailable, SilaLocalLicenseInitializationStatus.OnlineCheckRequired))
+                Return SilaLocalLicenseInitializationResult.FromStatus(status, If(status = SilaLocalLicenseInitializationStatus.DeviceMismatch, "بيانات التفعيل المحفوظة تخص جهازًا آخر. أدخل كود التفعيل لتفعيل هذا الجهاز.", "يلزم الاتصال بالإنترنت للتحقق من هذا الجهاز."))
             End If
             ' A persisted stop is checked after device binding and before the local terms, so
             ' valid dates cannot override a confirmed revocation.
             If HasPersistedAuthoritativeStop() Then
                 VelratoActivationLog.Append("Standalone", "Startup", _localAuthorityResultCode, 0, Nothing)
-                Return SilaLocalLicenseInitializationResult.FromStatus(VelratoLocalLicenseInitializationStatus.AuthoritativeStop, BuildAuthoritativeStopMessage(_localAuthorityResultCode, _localAuthorityStopScope, _localAuthorityDecisionUtc))
+                Return SilaLocalLicenseInitializationResult.FromStatus(SilaLocalLicenseInitializationStatus.AuthoritativeStop, BuildAuthoritativeStopMessage(_localAuthorityResultCode, _localAuthorityStopScope, _localAuthorityDecisionUtc))
             End If
             ' The effective authority state is applied before EvaluateLocalLicense reads it.
             ApplyEffectiveLocalAuthorityState()
             Dim localDecision As LicenseRuntimeDecision = EvaluateLocalLicense(Nothing)
             If Not localDecision.IsAllowed Then
                 Trace.WriteLine("Local license data was not recognized. Reason=" & localDecision.Reason.ToString() & "; Source=" & _localLicenseSource)
-                Return SilaLocalLicenseInitializationResult.FromStatus(VelratoLocalLicenseInitializationStatus.InvalidOrExpired, GetLocalLicenseDecisionMessage(localDecision))
+                Return SilaLocalLicenseInitializationResult.FromStatus(SilaLocalLicenseInitializationStatus.InvalidOrExpired, GetLocalLicenseDecisionMessage(localDecision))
             End If
             Trace.WriteLine("Local license ready. Type=" & GlobalVariables.ActivateionType & "; Modern=" & GlobalVariables.IsModernLicense.ToString() & "; Source=" & _localLicenseSource & "; Authority=" & _localAuthorityDecision & "; Result=" & _localAuthorityResultCode & "; Entitlements=" & CountActivationPermissions(GlobalVariables.ActivationModule).ToString())
-            Return SilaLocalLicenseInitializationResult.FromStatus(VelratoLocalLicenseInitializationStatus.Ready, "")
+            Return SilaLocalLicenseInitializationResult.FromStatus(SilaLocalLicenseInitializationStatus.Ready, "")
         End SyncLock
     End Function
 
@@ -61,7 +61,7 @@ Partial Public Module VelratoActivationRuntime
         Try
             Return JsonActivationHelper.WithActivationStoreLock(Of SilaLicenseRefreshResult)(Function() TryRefreshLicenseOnlineCore(mode, serverTimeoutSeconds))
         Catch ex As Exception
-            Return SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.Error, "تعذر التحقق من التفعيل حاليًا. أعد المحاولة لاحقًا؛ التفعيل محفوظ.", False, Nothing)
+            Return SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.Error, "تعذر التحقق من التفعيل حاليًا. أعد المحاولة لاحقًا؛ التفعيل محفوظ.", False, Nothing)
         End Try
     End Function
 
@@ -77,7 +77,7 @@ Partial Public Module VelratoActivationRuntime
                 ' The refresh compares against freshly loaded stored data, not whatever is
                 ' already in memory.
                 If Not LoadLocalLicense(True) Then
-                    Return SetLastResult(SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.Inconclusive, "تعذر قراءة بيانات التفعيل على هذا الجهاز. أعد تشغيل البرنامج ثم أعد المحاولة.", False, Nothing))
+                    Return SetLastResult(SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.Inconclusive, "تعذر قراءة بيانات التفعيل على هذا الجهاز. أعد تشغيل البرنامج ثم أعد المحاولة.", False, Nothing))
                 End If
                 Dim applicationCode = Convert.ToString(My.Settings.ApplicationName_).Trim()
                 Dim activationCode = If(GlobalVariables.ActivationKeyCode, String.Empty).Trim()
@@ -91,16 +91,16 @@ Partial Public Module VelratoActivationRuntime
                 ' The check is stricter than at startup: an empty fingerprint or any
                 ' non-matched binding ends the refresh.
                 If String.IsNullOrWhiteSpace(fingerprint) OrElse VelratoDeviceBindingPolicy.Evaluate(GlobalVariables.MachineSerial, fingerprint, True) <> SilaDeviceBindingStatus.Matched Then
-                    Return SetLastResult(SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.Inconclusive, "بيانات التفعيل المحفوظة تخص جهازًا آخر. أدخل كود التفعيل لتفعيل هذا الجهاز.", False, VelratoLicenseAuthorityPolicy.Classify("LOCAL_DEVICE_UNVERIFIED", "INCONCLUSIVE", Nothing, Nothing)))
+                    Return SetLastResult(SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.Inconclusive, "بيانات التفعيل المحفوظة تخص جهازًا آخر. أدخل كود التفعيل لتفعيل هذا الجهاز.", False, SilaLicenseAuthorityPolicy.Classify("LOCAL_DEVICE_UNVERIFIED", "INCONCLUSIVE", Nothing, Nothing)))
                 End If
                 If String.IsNullOrWhiteSpace(applicationCode) OrElse String.IsNullOrWhiteSpace(activationCode) OrElse String.IsNullOrWhiteSpace(fingerprint) Then
-                    Return SetLastResult(SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.Inconclusive, "بيانات التفعيل على هذا الجهاز غير مكتملة. أدخل كود التفعيل للمتابعة.", False, VelratoLicenseAuthorityPolicy.Classify("LOCAL_IDENTITY_MISSING", "INCONCLUSIVE", Nothing, Nothing)))
+                    Return SetLastResult(SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.Inconclusive, "بيانات التفعيل على هذا الجهاز غير مكتملة. أدخل كود التفعيل للمتابعة.", False, SilaLicenseAuthorityPolicy.Classify("LOCAL_IDENTITY_MISSING", "INCONCLUSIVE", Nothing, Nothing)))
                 End If
                 If Not HasInternet() Then
-                    Return SetLastResult(SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.NoInternet, "لا يوجد اتصال بالإنترنت. تحقق من الاتصال ثم أعد المحاولة؛ التفعيل محفوظ.", False, VelratoLicenseAuthorityPolicy.Unavailable("NO_INTERNET")))
+                    Return SetLastResult(SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.NoInternet, "لا يوجد اتصال بالإنترنت. تحقق من الاتصال ثم أعد المحاولة؛ التفعيل محفوظ.", False, SilaLicenseAuthorityPolicy.Unavailable("NO_INTERNET")))
                 End If
                 If Not CanOpenActivationServer(serverTimeoutSeconds) Then
-                    Return SetLastResult(SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.ServerUnavailable, "تعذر الاتصال بخدمة التفعيل حاليًا. أعد المحاولة لاحقًا؛ التفعيل محفوظ.", False, VelratoLicenseAuthorityPolicy.Unavailable("SERVER_UNAVAILABLE")))
+                    Return SetLastResult(SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.ServerUnavailable, "تعذر الاتصال بخدمة التفعيل حاليًا. أعد المحاولة لاحقًا؛ التفعيل محفوظ.", False, SilaLicenseAuthorityPolicy.Unavailable("SERVER_UNAVAILABLE")))
                 End If
                 Dim serverState As VelratoClientLicenseState = Nothing
                 Dim service As New VelratoModernActivationService(GetActivationConnectionString(serverTimeoutSeconds), serverTimeoutSeconds)
@@ -123,7 +123,7 @@ Partial Public Module VelratoActivationRuntime
                         Dim termsChanged = LicenseRuntimePolicy.HaveLicenseTermsChanged(previousType, previousExpireDate, GlobalVariables.ActivateionType, GlobalVariables.ActivationExpireDate)
                         ' A change in type or expiry alone still reports Success, but the
                         ' third argument is True only when the modules changed.
-                        Return SetLastResult(SilaLicenseRefreshResult.FromStatus(If(modulesChanged OrElse termsChanged, VelratoLicenseRefreshStatus.Success, VelratoLicenseRefreshStatus.Unchanged), If(modulesChanged OrElse termsChanged, "تم تحديث بيانات الاشتراك.", "لا يوجد تحديث جديد؛ التفعيل الحالي ساري."), modulesChanged, serverDecision))
+                        Return SetLastResult(SilaLicenseRefreshResult.FromStatus(If(modulesChanged OrElse termsChanged, SilaLicenseRefreshStatus.Success, SilaLicenseRefreshStatus.Unchanged), If(modulesChanged OrElse termsChanged, "تم تحديث بيانات الاشتراك.", "لا يوجد تحديث جديد؛ التفعيل الحالي ساري."), modulesChanged, serverDecision))
                     End If
                     ' The stop is persisted before returning, so the next startup sees it
                     ' through HasPersistedAuthoritativeStop even if the caller ignores this
@@ -131,19 +131,19 @@ Partial Public Module VelratoActivationRuntime
                     If serverDecision.Kind = SilaLicenseAuthorityKind.AuthoritativeStop Then
                         SaveAuthoritativeStopState(serverState, serverDecision)
                         VelratoActivationLog.Append("Standalone", "Refresh", serverDecision.ResultCode, 0, Nothing)
-                        Return SetLastResult(SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.InvalidLicenseConfirmed, BuildAuthoritativeStopMessage(serverDecision.ResultCode, serverDecision.StopScope.ToString(), serverDecision.ConfirmedAtUtc), False, serverDecision))
+                        Return SetLastResult(SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.InvalidLicenseConfirmed, BuildAuthoritativeStopMessage(serverDecision.ResultCode, serverDecision.StopScope.ToString(), serverDecision.ConfirmedAtUtc), False, serverDecision))
                     End If
                     ' The modern service answered with neither a usable Active state nor a
                     ' stop. Legacy is tried only if the fallback policy allows it, otherwise
                     ' the modern result code is shown as a support code.
                     If Not VelratoActivationFallbackPolicy.CanUseLegacy(refreshed, serverState, GlobalVariables.IsModernLicense) Then
-                        Return SetLastResult(SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.Inconclusive, WithSupportCode("لم يكتمل التحقق من التفعيل. أعد المحاولة لاحقًا؛ التفعيل محفوظ.", serverState.ResultCode), False, serverDecision))
+                        Return SetLastResult(SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.Inconclusive, WithSupportCode("لم يكتمل التحقق من التفعيل. أعد المحاولة لاحقًا؛ التفعيل محفوظ.", serverState.ResultCode), False, serverDecision))
                     End If
                 End If
                 ' This check matters when the modern refresh failed or returned no state. When
                 ' it was already passed above, it passes again here.
                 If Not VelratoActivationFallbackPolicy.CanUseLegacy(refreshed, serverState, GlobalVariables.IsModernLicense) Then
-                    Return SetLastResult(SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.Inconclusive, "لم يكتمل التحقق من التفعيل. أعد المحاولة لاحقًا؛ التفعيل محفوظ.", False, Nothing))
+                    Return SetLastResult(SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.Inconclusive, "لم يكتمل التحقق من التفعيل. أعد المحاولة لاحقًا؛ التفعيل محفوظ.", False, Nothing))
                 End If
                 ' Identity is checked on both sides of the legacy query, so a row fetched for
                 ' an identity that is no longer current is never applied.
@@ -155,16 +155,16 @@ Partial Public Module VelratoActivationRuntime
                     Return SetLastResult(CreateStaleRefreshResult())
                 End If
                 If row Is Nothing Then
-                    Dim missingRowDecision = VelratoLicenseAuthorityPolicy.Classify("LEGACY_ROW_MISSING", "INCONCLUSIVE", Nothing, Nothing)
+                    Dim missingRowDecision = SilaLicenseAuthorityPolicy.Classify("LEGACY_ROW_MISSING", "INCONCLUSIVE", Nothing, Nothing)
                     TraceAuthorityDecision("LEGACY_SERVER", missingRowDecision)
-                    Return SetLastResult(SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.Inconclusive, "لم يُعثر على سجل هذا الكود. أعد المحاولة لاحقًا؛ التفعيل محفوظ.", False, missingRowDecision))
+                    Return SetLastResult(SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.Inconclusive, "لم يُعثر على سجل هذا الكود. أعد المحاولة لاحقًا؛ التفعيل محفوظ.", False, missingRowDecision))
                 End If
                 ' A LIC_FLG value that cannot be read as a Boolean is inconclusive and never a
                 ' stop. Only an explicit false revokes the license.
                 If Not TryReadBoolean(row("LIC_FLG"), licenseFlag) Then
-                    Dim invalidFlagDecision = VelratoLicenseAuthorityPolicy.Classify("LEGACY_FLAG_INVALID", "INCONCLUSIVE", Nothing, Nothing)
+                    Dim invalidFlagDecision = SilaLicenseAuthorityPolicy.Classify("LEGACY_FLAG_INVALID", "INCONCLUSIVE", Nothing, Nothing)
                     TraceAuthorityDecision("LEGACY_SERVER", invalidFlagDecision)
-                    Return SetLastResult(SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.Inconclusive, "لم يكتمل التحقق من التفعيل. أعد المحاولة لاحقًا؛ التفعيل محفوظ.", False, invalidFlagDecision))
+                    Return SetLastResult(SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.Inconclusive, "لم يكتمل التحقق من التفعيل. أعد المحاولة لاحقًا؛ التفعيل محفوظ.", False, invalidFlagDecision))
                 End If
                 Dim serverModules = NormalizeActivationModule(row("ActivationModule"))
                 Dim serverDecisionUtc As Date = NormalizeUtc(CDate(row("DecisionUtc")))
@@ -176,27 +176,27 @@ Partial Public Module VelratoActivationRuntime
                     SaveConfirmedLicenseState(False, serverModules, disabledDecision)
                     TraceAuthorityDecision("LEGACY_SERVER", disabledDecision)
                     VelratoActivationLog.Append("Standalone", "Refresh", "LEGACY_DISABLED", 0, Nothing)
-                    Return SetLastResult(SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.InvalidLicenseConfirmed, BuildAuthoritativeStopMessage(disabledDecision.ResultCode, disabledDecision.StopScope.ToString(), disabledDecision.ConfirmedAtUtc), False, disabledDecision))
+                    Return SetLastResult(SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.InvalidLicenseConfirmed, BuildAuthoritativeStopMessage(disabledDecision.ResultCode, disabledDecision.StopScope.ToString(), disabledDecision.ConfirmedAtUtc), False, disabledDecision))
                 End If
                 ' Computed before SaveRecoveredLegacyActivation changes
                 ' GlobalVariables.ActivationModule; after the save, localModules would no
                 ' longer be the old value.
                 Dim legacyModulesChanged = Not String.Equals(serverModules, localModules, StringComparison.Ordinal)
                 Dim legacyTerms As VelratoLegacyLicenseTerms = ReadRecoverableLegacyTerms(row, activationCode, fingerprint, applicationCode)
-                Dim activeDecision = VelratoLicenseAuthorityPolicy.Classify("OK", "ACTIVE", "NONE", serverDecisionUtc)
+                Dim activeDecision = SilaLicenseAuthorityPolicy.Classify("OK", "ACTIVE", "NONE", serverDecisionUtc)
                 ' Without recoverable terms nothing is saved, and no authority decision is
                 ' attached to the result.
                 If legacyTerms Is Nothing Then
-                    Return SetLastResult(SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.Inconclusive, "بيانات الكود غير مكتملة على الخدمة. تواصل مع سيلا؛ التفعيل محفوظ.", False, Nothing))
+                    Return SetLastResult(SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.Inconclusive, "بيانات الكود غير مكتملة على الخدمة. تواصل مع سيلا؛ التفعيل محفوظ.", False, Nothing))
                 End If
                 SaveRecoveredLegacyActivation(row, legacyTerms, activationCode, fingerprint, applicationCode, False)
                 TraceAuthorityDecision("LEGACY_SERVER", activeDecision)
                 Dim legacyTermsChanged = LicenseRuntimePolicy.HaveLicenseTermsChanged(previousType, previousExpireDate, GlobalVariables.ActivateionType, GlobalVariables.ActivationExpireDate)
                 If legacyModulesChanged OrElse legacyTermsChanged Then
-                    Return SetLastResult(SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.Success, "تم تحديث بيانات الاشتراك.", legacyModulesChanged, activeDecision))
+                    Return SetLastResult(SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.Success, "تم تحديث بيانات الاشتراك.", legacyModulesChanged, activeDecision))
                 End If
-                Return SetLastResult(SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.Unchanged, "لا يوجد تحديث جديد؛ التفعيل الحالي ساري.", False, activeDecision))
-            Catch staleEx As VelratoActivationStaleAuthoritySnapshotException
+                Return SetLastResult(SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.Unchanged, "لا يوجد تحديث جديد؛ التفعيل الحالي ساري.", False, activeDecision))
+            Catch staleEx As SilaActivationStaleAuthoritySnapshotException
                 LoadLocalLicense(True)
                 Trace.WriteLine("Reloaded a newer persisted activation authority after rejecting a stale server snapshot.")
                 Return SetLastResult(CreatePersistedAuthorityResultAfterStaleSnapshot())
@@ -205,7 +205,7 @@ Partial Public Module VelratoActivationRuntime
                 ' disk after a run that stopped partway.
                 LoadLocalLicense(True)
                 Trace.WriteLine("License refresh unavailable. ErrorType=" & ex.GetType().Name)
-                Return SetLastResult(SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.Error, "تعذر إكمال التحقق من التفعيل. أعد المحاولة لاحقًا؛ التفعيل محفوظ.", False, VelratoLicenseAuthorityPolicy.Unavailable(ex.GetType().Name)))
+                Return SetLastResult(SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.Error, "تعذر إكمال التحقق من التفعيل. أعد المحاولة لاحقًا؛ التفعيل محفوظ.", False, SilaLicenseAuthorityPolicy.Unavailable(ex.GetType().Name)))
             End Try
         End SyncLock
     End Function
@@ -217,20 +217,20 @@ Partial Public Module VelratoActivationRuntime
     ''' </summary>
     Private Function CreatePersistedAuthorityResultAfterStaleSnapshot() As SilaLicenseRefreshResult
         Dim decisionUtc = _localAuthorityDecisionUtc
-        Dim decision = VelratoLicenseAuthorityPolicy.Classify(_localAuthorityResultCode, _localAuthorityDecision, _localAuthorityStopScope, decisionUtc)
+        Dim decision = SilaLicenseAuthorityPolicy.Classify(_localAuthorityResultCode, _localAuthorityDecision, _localAuthorityStopScope, decisionUtc)
         If HasPersistedAuthoritativeStop() Then
             If decision.Kind <> SilaLicenseAuthorityKind.AuthoritativeStop Then
                 ' If classification did not yield a stop, one is built. Scope "DEVICE" in any
                 ' case maps to Device, and every other value maps to License.
                 decision = New VelratoLicenseAuthorityDecision With {.Kind = SilaLicenseAuthorityKind.AuthoritativeStop, .ResultCode = _localAuthorityResultCode, .StopScope = If(String.Equals(_localAuthorityStopScope, "DEVICE", StringComparison.OrdinalIgnoreCase), SilaLicenseStopScope.Device, SilaLicenseStopScope.License), .ConfirmedAtUtc = decisionUtc}
             End If
-            Return SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.InvalidLicenseConfirmed, BuildAuthoritativeStopMessage(decision.ResultCode, decision.StopScope.ToString(), decision.ConfirmedAtUtc), False, decision)
+            Return SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.InvalidLicenseConfirmed, BuildAuthoritativeStopMessage(decision.ResultCode, decision.StopScope.ToString(), decision.ConfirmedAtUtc), False, decision)
         End If
         If GlobalVariables.licFlag AndAlso String.Equals(_localAuthorityDecision, "ACTIVE", StringComparison.OrdinalIgnoreCase) AndAlso decisionUtc.HasValue AndAlso decisionUtc.Value <> Date.MinValue Then
             decision = New VelratoLicenseAuthorityDecision With {.Kind = SilaLicenseAuthorityKind.Active, .ResultCode = _localAuthorityResultCode, .StopScope = SilaLicenseStopScope.None, .ConfirmedAtUtc = decisionUtc}
-            Return SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.Unchanged, "لا يوجد تحديث جديد؛ التفعيل الحالي ساري.", False, decision)
+            Return SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.Unchanged, "لا يوجد تحديث جديد؛ التفعيل الحالي ساري.", False, decision)
         End If
-        Return SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.Inconclusive, "لم يكتمل التحقق من التفعيل. أعد المحاولة؛ التفعيل محفوظ.", False, decision)
+        Return SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.Inconclusive, "لم يكتمل التحقق من التفعيل. أعد المحاولة؛ التفعيل محفوظ.", False, decision)
     End Function
 
     Private Sub ExecuteActivationReplacementTransactionLegacy(operation As Action)
@@ -259,7 +259,7 @@ Partial Public Module VelratoActivationRuntime
 
     Private Function CreateStaleRefreshResult() As SilaLicenseRefreshResult
         Trace.WriteLine("Discarded activation refresh response because its queried identity is no longer current.")
-        Return SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.Inconclusive, "تغيرت بيانات التفعيل أثناء التحقق. أعد المحاولة؛ التفعيل محفوظ.", False, VelratoLicenseAuthorityPolicy.Classify("STALE_REFRESH_IDENTITY", "INCONCLUSIVE", Nothing, Nothing))
+        Return SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.Inconclusive, "تغيرت بيانات التفعيل أثناء التحقق. أعد المحاولة؛ التفعيل محفوظ.", False, SilaLicenseAuthorityPolicy.Classify("STALE_REFRESH_IDENTITY", "INCONCLUSIVE", Nothing, Nothing))
     End Function
 
     ''' <summary>

@@ -201,7 +201,7 @@ Partial Public Module VelratoActivationRuntime
         _isLocalLicenseInitialized = False
         ResetLocalAuthorityMetadata()
 
-        LastRefreshResult = SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.Unchanged, "", False, Nothing)
+        LastRefreshResult = SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.Unchanged, "", False, Nothing)
         GlobalVariables.ResetActivationPermissionCache()
         DorteNex.StoreDataSet.StoredaTable.Rows.Clear()
     End Sub
@@ -426,7 +426,7 @@ Partial Public Module VelratoActivationRuntime
             Return False
         End If
 
-        Dim authority = VelratoLicenseAuthorityPolicy.Classify(
+        Dim authority = SilaLicenseAuthorityPolicy.Classify(
             _localAuthorityResultCode,
             _localAuthorityDecision,
             _localAuthorityStopScope,

@@ -218,8 +218,8 @@ Partial Public Module VelratoActivationRuntime
             End If
             ' Only Legacy and Unknown routes fall through to the JSON store. Other routes with no
             ' binding get an empty string.
-            If work.Route <> VelratoLicenseRoute.Legacy AndAlso
-               work.Route <> VelratoLicenseRoute.Unknown Then Return String.Empty
+            If work.Route <> SilaLicenseRoute.Legacy AndAlso
+               work.Route <> SilaLicenseRoute.Unknown Then Return String.Empty
             Try
                 Return JsonActivationHelper.ReadCodeForReplacement()
             Catch ex As Exception
@@ -298,7 +298,7 @@ Partial Public Module VelratoActivationRuntime
         plan.NeedsConfirmation = plan.Existing Is Nothing AndAlso
             plan.Preflight.Allowed AndAlso
             (plan.Preflight.NeedsReplacement OrElse
-             discovery.Work.Route = VelratoLicenseRoute.Grouped OrElse
+             discovery.Work.Route = SilaLicenseRoute.Grouped OrElse
              PeekStoredActivation() OrElse
              IsActivationResetPending)
         Return plan
@@ -352,7 +352,7 @@ Partial Public Module VelratoActivationRuntime
                                 intent.BusinessId,
                                 intent.PreviousCode,
                                 ownerName)
-                        ElseIf plan.Discovery.Work.Route = VelratoLicenseRoute.Grouped Then
+                        ElseIf plan.Discovery.Work.Route = SilaLicenseRoute.Grouped Then
                             result = result.Service.ReplaceFromGroup(
                                 plan.Journal.Paths.AppCode,
                                 intent.Code,
@@ -417,17 +417,17 @@ Partial Public Module VelratoActivationRuntime
         Return LicenseSession.WithReplacementTransaction(
             Function()
                 Dim paths = LicenseSession.ReplacementPaths
-                Dim coordinator As VelratoGroupedCoordinator = Nothing
+                Dim coordinator As SilaGroupedCoordinator = Nothing
                 Dim response = result.Response
                 Dim management = result.Management
                 If VelratoCloudRuntime.SaveManagedActivation(response, paths) = True Then
                     result.ManagedSaved = True
                     ' Sentinels are pruned only after the managed activation saved. A failed save
                     ' leaves them in place.
-                    VelratoGroupedCoordinator.PruneGroupedSentinelsForBusiness(paths, intent.BusinessId, intent.PreviousBusinessId)
-                    VelratoGroupedCoordinator.RemoveGroupedSentinels(paths, intent.RelatedBusinesses)
+                    SilaGroupedCoordinator.PruneGroupedSentinelsForBusiness(paths, intent.BusinessId, intent.PreviousBusinessId)
+                    SilaGroupedCoordinator.RemoveGroupedSentinels(paths, intent.RelatedBusinesses)
                     If management Is Nothing Then
-                        coordinator = New VelratoGroupedCoordinator(paths, Nothing, Nothing)
+                        coordinator = New SilaGroupedCoordinator(paths, Nothing, Nothing)
                         management = coordinator.BuildManagement(
                             response,
                             result.Work,
@@ -456,7 +456,7 @@ Partial Public Module VelratoActivationRuntime
         ByVal business As Guid) As Boolean
 
         Dim paths = LicenseSession.ReplacementPaths
-        Dim coordinator As New VelratoGroupedCoordinator(paths, Nothing, Nothing)
+        Dim coordinator As New SilaGroupedCoordinator(paths, Nothing, Nothing)
         Return coordinator.WithExplicitReplacement(
             Function()
                 ' A failed grouped save returns False without reloading the company list.

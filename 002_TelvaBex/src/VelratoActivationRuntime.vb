@@ -13,7 +13,7 @@ Partial Public Module VelratoActivationRuntime
     ''' </summary>
     Private LicenseSession As New SilaLicenseSession(
         Function()
-            Return New VelratoGroupedCoordinator(
+            Return New SilaGroupedCoordinator(
                 VelratoGroupedRootResolver.Resolve(
                     Path.Combine(
                         Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData),
@@ -105,7 +105,7 @@ Partial Public Module VelratoActivationRuntime
             End If
             ' False means this check does not apply on the legacy route. In that case allowed is
             ' left as the caller passed it.
-            If CaptureLicenseWork().Route = VelratoLicenseRoute.Legacy Then
+            If CaptureLicenseWork().Route = SilaLicenseRoute.Legacy Then
                 Return False
             End If
             allowed = False
@@ -329,7 +329,7 @@ Partial Public Module VelratoActivationRuntime
             If succeeded IsNot Nothing AndAlso succeeded() Then
                 SelfHealAfterActivation(startedUtc)
             End If
-            If discovery.Work.Route = VelratoLicenseRoute.Legacy Then
+            If discovery.Work.Route = SilaLicenseRoute.Legacy Then
                 ClearLocalActivationMemory()
             End If
         End SyncLock
@@ -350,7 +350,7 @@ Partial Public Module VelratoActivationRuntime
     End Function
 
     Private Function CanUseLegacy() As Boolean
-        Return _legacyEntryDepth > 0 OrElse CaptureLicenseWork().Route = VelratoLicenseRoute.Legacy
+        Return _legacyEntryDepth > 0 OrElse CaptureLicenseWork().Route = SilaLicenseRoute.Legacy
     End Function
 
     Public Function LoadLocalLicense(Optional recoverFromJson As Boolean = True) As Boolean
@@ -377,7 +377,7 @@ Partial Public Module VelratoActivationRuntime
             ' "STALE_CONTEXT" rather than being evaluated against the new company.
             If work IsNot Nothing AndAlso Not LicenseSession.IsCurrent(work) Then
                 Return New SilaLocalLicenseInitializationResult With {
-                    .Status = VelratoLocalLicenseInitializationStatus.LoadFailed,
+                    .Status = SilaLocalLicenseInitializationStatus.LoadFailed,
                     .Message = "STALE_CONTEXT",
                     .LicenseWork = work}
             End If
@@ -401,13 +401,13 @@ Partial Public Module VelratoActivationRuntime
             ' "RESET_PENDING". Anything else maps to NotActivated. A transient denial overrides
             ' this to LoadFailed below.
             Dim initializationStatus = If(result.Allowed,
-                VelratoLocalLicenseInitializationStatus.Ready,
+                SilaLocalLicenseInitializationStatus.Ready,
                 If(CaptureLicenseWork().Context IsNot Nothing AndAlso result.Status <> "RESET_PENDING",
-                    VelratoLocalLicenseInitializationStatus.Denied,
-                    VelratoLocalLicenseInitializationStatus.NotActivated))
+                    SilaLocalLicenseInitializationStatus.Denied,
+                    SilaLocalLicenseInitializationStatus.NotActivated))
             Dim isTransient = Not result.Allowed AndAlso IsTransientEvaluationStatus(result.Status)
             If isTransient Then
-                initializationStatus = VelratoLocalLicenseInitializationStatus.LoadFailed
+                initializationStatus = SilaLocalLicenseInitializationStatus.LoadFailed
             End If
             If Not result.Allowed Then
                 VelratoActivationLog.Note("Grouped", "Initialize", result.Status, Nothing)
@@ -438,7 +438,7 @@ Partial Public Module VelratoActivationRuntime
                 savedUtc = _groupedResult.DeviceLease.ServerUtc.Value
             End If
         End If
-        Return VelratoDeviceIdentity.SavedStatePrecedesCloneMark(VelratoDeviceIdentity.CloneDetectedAtUtc, savedUtc)
+        Return SilaDeviceIdentity.SavedStatePrecedesCloneMark(SilaDeviceIdentity.CloneDetectedAtUtc, savedUtc)
     End Function
 
     Public Function TryRefreshLicenseOnline(mode As SilaLicenseRefreshMode,
@@ -451,7 +451,7 @@ Partial Public Module VelratoActivationRuntime
         If LicenseSession.UsingRememberedIdentity Then
             Return New SilaLicenseRefreshResult With {
                 .LicenseWork = work,
-                .Status = VelratoLicenseRefreshStatus.Inconclusive,
+                .Status = SilaLicenseRefreshStatus.Inconclusive,
                 .ResultCode = "BRANCH_ONLINE_REQUIRED",
                 .Message = "التفعيل يحتاج الاتصال بالشركة. انتظر عودة الاتصال."}
         End If
@@ -466,12 +466,12 @@ Partial Public Module VelratoActivationRuntime
                 Return New SilaLicenseRefreshResult With {
                     .LicenseWork = work,
                     .Status = If(VelratoCloudRuntime.CloudEntitlementAllowed,
-                        VelratoLicenseRefreshStatus.Refreshed,
-                        VelratoLicenseRefreshStatus.Revoked)}
+                        SilaLicenseRefreshStatus.Refreshed,
+                        SilaLicenseRefreshStatus.Revoked)}
             Catch ex As Exception
                 Return New SilaLicenseRefreshResult With {
                     .LicenseWork = work,
-                    .Status = VelratoLicenseRefreshStatus.ServerUnavailable,
+                    .Status = SilaLicenseRefreshStatus.ServerUnavailable,
                     .Message = "تعذر تجديد إذن الاتصال السحابي."}
             End Try
         End If

@@ -139,12 +139,12 @@ Public NotInheritable Class VelratoAgentColumnPolicy
                 r.Debit += deb
                 r.Credit += crd
                 r.Movements += 1
-                If r.Account = "" AndAlso accountCol IsNot Nothing Then r.Account = VelratoTreeResolver.OneLine(Convert.ToString(row(accountCol), CultureInfo.InvariantCulture))
+                If r.Account = "" AndAlso accountCol IsNot Nothing Then r.Account = SilaTreeResolver.OneLine(Convert.ToString(row(accountCol), CultureInfo.InvariantCulture))
             End If
         Next
 
         If r.Account = "" AndAlso accountCol IsNot Nothing AndAlso table.Rows.Count > 0 Then
-            r.Account = VelratoTreeResolver.OneLine(Convert.ToString(table.Rows(0)(accountCol), CultureInfo.InvariantCulture))
+            r.Account = SilaTreeResolver.OneLine(Convert.ToString(table.Rows(0)(accountCol), CultureInfo.InvariantCulture))
         End If
         'الرصيد الختامي = رصيد أول المدة مضافًا إليه المدين ومطروحًا منه الدائن
         r.Closing = r.Opening + r.Debit - r.Credit
@@ -188,7 +188,7 @@ Public NotInheritable Class VelratoAgentColumnPolicy
     Friend Shared Function CatalogNeverTotal() As HashSet(Of String)
         Dim connection As String = ""
         Try
-            connection = VelratoSqlExecutor.GetConnectionString()
+            connection = SilaSqlExecutor.GetConnectionString()
         Catch
         End Try
         ' With no connection string the result is Nothing and nothing is cached.

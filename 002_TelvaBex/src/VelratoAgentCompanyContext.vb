@@ -28,7 +28,7 @@ Public NotInheritable Class VelratoAgentCompanyContext
     Public Shared Function Lines(session As SilaTelegramAuthSession) As String
         Dim conn As String = ""
         Try
-            conn = VelratoSqlExecutor.GetConnectionString()
+            conn = SilaSqlExecutor.GetConnectionString()
         Catch
         End Try
         ' A missing session shares the group-0 entry.
@@ -72,14 +72,14 @@ Public NotInheritable Class VelratoAgentCompanyContext
         Dim mods As New List(Of String)()
         ' Each module is probed on its own. A module's name is listed only when its probe
         ' returns True.
-        If VelratoAgentCoreTools.SafeBool(Function() VelratoProjectSettings.IsEnabled()) Then mods.Add("المشاريع")
-        If VelratoAgentCoreTools.SafeBool(Function() VelratoBranchSettings.IsEnabled()) Then mods.Add("الفروع")
-        If VelratoAgentCoreTools.SafeBool(Function() VelratoSubLedgerSettings.IsEnabled()) Then mods.Add("الحسابات التحليلية")
-        If VelratoAgentCoreTools.SafeBool(Function() VelratoCostCenterSettings.IsEnabled()) Then mods.Add("مراكز التكلفة")
-        If VelratoAgentCoreTools.SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("Shifts")) Then mods.Add("الورديات")
-        If VelratoAgentCoreTools.SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("Payroll")) Then mods.Add("المرتبات")
-        If VelratoAgentCoreTools.SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("FixedAssets")) Then mods.Add("الأصول الثابتة")
-        If VelratoAgentCoreTools.SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("WorkOrders")) Then mods.Add("أوامر العمل")
+        If SilaAgentCoreTools.SafeBool(Function() VelratoProjectSettings.IsEnabled()) Then mods.Add("المشاريع")
+        If SilaAgentCoreTools.SafeBool(Function() VelratoBranchSettings.IsEnabled()) Then mods.Add("الفروع")
+        If SilaAgentCoreTools.SafeBool(Function() SilaSubLedgerSettings.IsEnabled()) Then mods.Add("الحسابات التحليلية")
+        If SilaAgentCoreTools.SafeBool(Function() SilaCostCenterSettings.IsEnabled()) Then mods.Add("مراكز التكلفة")
+        If SilaAgentCoreTools.SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("Shifts")) Then mods.Add("الورديات")
+        If SilaAgentCoreTools.SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("Payroll")) Then mods.Add("المرتبات")
+        If SilaAgentCoreTools.SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("FixedAssets")) Then mods.Add("الأصول الثابتة")
+        If SilaAgentCoreTools.SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("WorkOrders")) Then mods.Add("أوامر العمل")
         If mods.Count > 0 Then sb.AppendLine("- الأنظمة المفعلة: " & String.Join("، ", mods.ToArray()))
 
         If session IsNot Nothing AndAlso conn <> "" Then
@@ -125,7 +125,7 @@ Public NotInheritable Class VelratoAgentCompanyContext
         Try
             ' Both a lookup failure and no pending plan yield an empty string, meaning nothing
             ' to report.
-            If Not VelratoAiSessionStore.TryGetLatestPendingPlanByChat(chatId, pend, k) OrElse pend Is Nothing Then Return ""
+            If Not SilaAiSessionStore.TryGetLatestPendingPlanByChat(chatId, pend, k) OrElse pend Is Nothing Then Return ""
         Catch
             Return ""
         End Try

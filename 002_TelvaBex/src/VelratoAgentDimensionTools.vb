@@ -8,17 +8,17 @@ Public NotInheritable Class VelratoAgentDimensionTools
         ' Each availability check is wrapped in SafeBool so a failing settings or schema read does
         ' not propagate from the check.
         Dim AvailSubLedger As Func(Of SilaAgentToolContext, Boolean) =
-            Function(ctx) VelratoAgentCoreTools.SafeBool(Function()
-                                                          Return VelratoSubLedgerSettings.Load(ctx.ConnectionString).Enabled
+            Function(ctx) SilaAgentCoreTools.SafeBool(Function()
+                                                          Return SilaSubLedgerSettings.Load(ctx.ConnectionString).Enabled
                                                       End Function)
         Dim AvailProjects As Func(Of SilaAgentToolContext, Boolean) =
-            Function(ctx) VelratoAgentCoreTools.SafeBool(Function()
+            Function(ctx) SilaAgentCoreTools.SafeBool(Function()
                                                           ' Projects need both the company flag and a ready
                                                           ' schema before the tools are offered.
-                                                          Return ProjectsEnabled(ctx.ConnectionString) AndAlso VelratoProjectService.SchemaReady(ctx.ConnectionString)
+                                                          Return ProjectsEnabled(ctx.ConnectionString) AndAlso SilaProjectService.SchemaReady(ctx.ConnectionString)
                                                       End Function)
         Dim AvailBranches As Func(Of SilaAgentToolContext, Boolean) =
-            Function(ctx) VelratoAgentCoreTools.SafeBool(Function()
+            Function(ctx) SilaAgentCoreTools.SafeBool(Function()
                                                           Return BranchesEnabled(ctx.ConnectionString) AndAlso VelratoBranchService.SchemaReady(ctx.ConnectionString)
                                                       End Function)
 
@@ -54,7 +54,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
                 DorteNex.Prop("from", "string", "yyyy-MM-dd", Nothing),
                 DorteNex.Prop("to", "string", "yyyy-MM-dd", Nothing)}, "account"),
             .AnyPermission = New String() {"BarParty", "BarSubLedgerParties"},
-            .IsAvailable = Function(ctx) VelratoAgentCoreTools.SafeBool(Function() VelratoPartyService.SchemaReady(ctx.ConnectionString)),
+            .IsAvailable = Function(ctx) SilaAgentCoreTools.SafeBool(Function() SilaPartyService.SchemaReady(ctx.ConnectionString)),
             .Handler = Function(ctx, args) Task.FromResult(ExecuteCaptured(ctx, Function() PartyCard(ctx, args), "BarParty", "BarSubLedgerParties"))})
 
         out.Add(New SilaAgentTool() With {
@@ -125,9 +125,9 @@ Public NotInheritable Class VelratoAgentDimensionTools
             ' The query uses TOP(1), so the count can only be 0 or 1. A missing settings row
             ' throws and ends in the generic failure.
             If settings.Rows.Count <> 1 Then Throw New InvalidOperationException("Company settings unavailable")
-            Using capture = VelratoSqlExecutor.BeginCapturedReportRead(source)
-                Using scope = VelratoExecutionUserContext.BeginIsolatedScope()
-                    With VelratoExecutionUserContext.Current
+            Using capture = SilaSqlExecutor.BeginCapturedReportRead(source)
+                Using scope = SilaExecutionUserContext.BeginIsolatedScope()
+                    With SilaExecutionUserContext.Current
                         .User = userNo.ToString(System.Globalization.CultureInfo.InvariantCulture)
                         .ProgDt = settings
                         .ProgDr = settings.Rows(0)
@@ -143,7 +143,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
                             ' are set. Otherwise the legacy row is used as loaded.
                             If reportSubject.Snapshot.SchemaReady AndAlso reportSubject.Snapshot.Migrated AndAlso
                                reportSubject.Snapshot.RoleConfigured AndAlso reportSubject.Snapshot.EnforcementEnabled Then
-                                VelratoLegacyPermissionProjection.ApplyWithSnapshot(.UserDr, userNo, reportSubject.Snapshot)
+                                SilaLegacyPermissionProjection.ApplyWithSnapshot(.UserDr, userNo, reportSubject.Snapshot)
                             End If
                         End If
                     End With
@@ -186,7 +186,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
     Friend Shared Function ResolveProjectId(cs As String, text As String) As Long
         Dim t = (If(text, "")).Trim()
         If t = "" Then Return 0
-        Dim table = VelratoProjectService.ReadProjects(cs, False, False, 0)
+        Dim table = SilaProjectService.ReadProjects(cs, False, False, 0)
         Dim needle = VelratoCanonicalTerms.NormalizeArabic(t).ToLowerInvariant()
         Dim matches As New List(Of DataRow)(),
             exactMatches As New List(Of DataRow)()
@@ -219,7 +219,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
             Return True
         End If
         Dim source = ctx.ConnectionString
-        mainBranchID = VelratoBranchSession.MainBranchId(source)
+        mainBranchID = SilaBranchSession.MainBranchId(source)
         Dim allowed = AllowedBranches(ctx)
         ' With no branch given, an unrestricted user gets all branches and a user with exactly one
         ' allowed branch gets that branch. A user with several allowed branches must name one.
@@ -278,7 +278,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
         If snapshot Is Nothing OrElse snapshot.LoadFailed OrElse snapshot.StoreUnavailable OrElse snapshot.UserNo <> userNo Then
             Throw New InvalidOperationException("تعذر تثبيت صلاحيات مصدر التقرير.")
         End If
-        Dim data = VelratoPermissionDiagnostics.LoadLegacyRow(userNo, source)
+        Dim data = SilaPermissionDiagnostics.LoadLegacyRow(userNo, source)
         ' Only user 0 may have no legacy row. Every other user needs one to define their scope.
         If userNo <> 0 AndAlso data Is Nothing Then Throw New InvalidOperationException("تعذر تثبيت نطاق المستخدم.")
         Return SilaPermissionSubject.ForUser(userNo, data, snapshot)
@@ -287,7 +287,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
     Private Shared Function BranchesEnabled(source As String) As Boolean
         Using cn As New Data.SqlClient.SqlConnection(source)
             cn.Open()
-            Return VelratoBranchSession.ReadFeatureEnabled(cn, Nothing)
+            Return SilaBranchSession.ReadFeatureEnabled(cn, Nothing)
         End Using
     End Function
 
@@ -316,13 +316,13 @@ Public NotInheritable Class VelratoAgentDimensionTools
         Dim cs = ctx.ConnectionString
         DemandWholeLedgerScope(ctx)
         Dim asOf = ParseDate(DorteNex.Str(args, "as_of"), DateTime.Today)
-        Dim controls = VelratoSubLedgerControlService.LoadControls(cs)
+        Dim controls = SilaSubLedgerControlService.LoadControls(cs)
         If controls.Count = 0 Then Return SilaAgentToolResult.Text("لا توجد حسابات إجمالية معرفة للحساب التحليلي.", 0)
-        Dim table = VelratoSubLedgerReportService.LoadSummary(cs, controls, VelratoSubLedgerControlService.ChartMode(), asOf)
+        Dim table = SilaSubLedgerReportService.LoadSummary(cs, controls, SilaSubLedgerControlService.ChartMode(), asOf)
         Dim sb As New System.Text.StringBuilder("ملخص الحسابات التحليلية حتى " & asOf.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & vbLf)
         sb.AppendLine(DorteNex.TableForModel(table, 30, 3000))
         If DorteNex.Bool(args, "checks", False) Then
-            Dim checks = VelratoSubLedgerReportService.LoadChecks(cs, controls, VelratoSubLedgerControlService.ChartMode(), asOf)
+            Dim checks = SilaSubLedgerReportService.LoadChecks(cs, controls, SilaSubLedgerControlService.ChartMode(), asOf)
             sb.AppendLine("فحوص المطابقة:")
             sb.AppendLine(DorteNex.TableForModel(checks, 30, 3000))
         End If
@@ -335,13 +335,13 @@ Public NotInheritable Class VelratoAgentDimensionTools
         Dim asOf = ParseDate(DorteNex.Str(args, "as_of"), DateTime.Today)
         ' Any basis other than "due", including an empty one, ages by document date.
         Dim byDue = (DorteNex.Str(args, "basis").ToLowerInvariant() = "due")
-        Dim controls = VelratoSubLedgerControlService.LoadControls(cs)
+        Dim controls = SilaSubLedgerControlService.LoadControls(cs)
         Dim ctrlFilter = VelratoCanonicalTerms.NormalizeArabic(DorteNex.Str(args, "control")).ToLowerInvariant()
         If ctrlFilter <> "" Then
             ' The control text matches either the control account's tree name or its party type
             ' caption, as a substring after normalization.
             controls = controls.Where(Function(c) VelratoCanonicalTerms.NormalizeArabic(If(c.TreeName, "")).ToLowerInvariant().Contains(ctrlFilter) _
-                                     OrElse VelratoCanonicalTerms.NormalizeArabic(VelratoSubLedgerControlService.PartyTypeCaption(c.PartyType)).ToLowerInvariant().Contains(ctrlFilter)).ToList()
+                                     OrElse VelratoCanonicalTerms.NormalizeArabic(SilaSubLedgerControlService.PartyTypeCaption(c.PartyType)).ToLowerInvariant().Contains(ctrlFilter)).ToList()
         End If
         If controls.Count = 0 Then Return SilaAgentToolResult.Text("لم أجد حسابًا إجماليًا مطابقًا.", 0)
         Dim visibleOnly As Long = 0
@@ -349,27 +349,27 @@ Public NotInheritable Class VelratoAgentDimensionTools
         ' A value of 0 means no cost-center filter. This happens for user 0 and for users allowed
         ' to change cost centers.
         If Not VelratoPermissionEvaluator.EvaluateLegacyPermissionFor(subject, "ChangeTreeCost", False).ExecuteAllowed Then visibleOnly = SecurityNumber(subject, "TreeCostID")
-        Dim table = VelratoSubLedgerReportService.LoadAging(cs, controls, VelratoSubLedgerControlService.ChartMode(), asOf, byDue, visibleOnly)
+        Dim table = SilaSubLedgerReportService.LoadAging(cs, controls, SilaSubLedgerControlService.ChartMode(), asOf, byDue, visibleOnly)
         Dim totalSb As New System.Text.StringBuilder()
         Dim bucketCap As New Dictionary(Of String, String) From {
             {"NotDue", "غير مستحق"}, {"D30", "حتى 30 يومًا"}, {"D60", "31-60"}, {"D90", "61-90"}, {"D180", "91-180"}, {"Over180", "أكثر من 180"}}
         totalSb.AppendLine("أعمار الديون حتى " & asOf.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & " (" & If(byDue, "حسب الاستحقاق", "حسب تاريخ المستند") & ")، الحسابات: " & table.Rows.Count.ToString(Globalization.CultureInfo.InvariantCulture))
         ' Totals are summed over every row before the top-N cut, so they cover the full scope, not
         ' only the listed rows.
-        totalSb.Append("الإجماليات: الرصيد " & VelratoAgentAccountingTools.Fmt(SumColumn(table, "Balance")))
+        totalSb.Append("الإجماليات: الرصيد " & SilaAgentAccountingTools.Fmt(SumColumn(table, "Balance")))
         ' Each key from AgingBuckets must exist in bucketCap. An unknown key throws, and the whole
         ' report fails.
-        For Each bucketKey In VelratoSubLedgerReportService.AgingBuckets
-            totalSb.Append(" | " & bucketCap(bucketKey) & " " & VelratoAgentAccountingTools.Fmt(SumColumn(table, bucketKey)))
+        For Each bucketKey In SilaSubLedgerReportService.AgingBuckets
+            totalSb.Append(" | " & bucketCap(bucketKey) & " " & SilaAgentAccountingTools.Fmt(SumColumn(table, bucketKey)))
         Next
         totalSb.AppendLine()
-        totalSb.AppendLine("دفعات مقدمة: " & VelratoAgentAccountingTools.Fmt(SumColumn(table, "Advance")) & " | تجاوز السقف: " & VelratoAgentAccountingTools.Fmt(SumColumn(table, "OverLimit")))
+        totalSb.AppendLine("دفعات مقدمة: " & SilaAgentAccountingTools.Fmt(SumColumn(table, "Advance")) & " | تجاوز السقف: " & SilaAgentAccountingTools.Fmt(SumColumn(table, "OverLimit")))
         ' top is clamped to 1..50, so 100 becomes 50 and 0 becomes 1.
         Dim topN = CInt(Math.Max(1, Math.Min(50, DorteNex.Int(args, "top", 15))))
         Dim topTable = table.Clone()
         ' Rows are ranked by absolute balance, so large credit balances rank alongside large
         ' debts.
-        For Each row As DataRow In table.Rows.Cast(Of DataRow).OrderByDescending(Function(r) Math.Abs(VelratoAgentAccountingTools.ToDec(r("Balance")))).Take(topN)
+        For Each row As DataRow In table.Rows.Cast(Of DataRow).OrderByDescending(Function(r) Math.Abs(SilaAgentAccountingTools.ToDec(r("Balance")))).Take(topN)
             topTable.ImportRow(row)
         Next
         ' Internal ID columns are removed from the text table only. The PDF below is built from
@@ -409,17 +409,17 @@ Public NotInheritable Class VelratoAgentDimensionTools
         Dim cs = ctx.ConnectionString
         DemandWholeLedgerScope(ctx)
         ' On web turns the account text goes through AccountTextForLegacy before it is resolved.
-        Dim resolved = VelratoTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = If(VelratoAssistantGateway.IsWebTurn, VelratoAgentCoreTools.AccountTextForLegacy(DorteNex.Str(args, "account"), ctx), DorteNex.Str(args, "account"))}, "account", ctx.LogContext)
+        Dim resolved = SilaTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = If(SilaAssistantGateway.IsWebTurn, SilaAgentCoreTools.AccountTextForLegacy(DorteNex.Str(args, "account"), ctx), DorteNex.Str(args, "account"))}, "account", ctx.LogContext)
         If resolved Is Nothing OrElse Not resolved.IsResolved Then Return SilaAgentToolResult.Fail("الحساب غير محدد بدقة. استعمل find_account أولًا.")
         Dim TreeID = resolved.ResolvedEntity.Id.Value
-        Dim partyID = VelratoPartyService.FindByTreeID(cs, TreeID)
+        Dim partyID = SilaPartyService.FindByTreeID(cs, TreeID)
         Dim sb As New System.Text.StringBuilder()
         sb.AppendLine("الحساب: " & resolved.ResolvedEntity.Name & " (" & TreeID.ToString(Globalization.CultureInfo.InvariantCulture) & ")")
         Dim trees As New List(Of Long) From {TreeID}
         ' When the account belongs to a unified party card, its linked customer and supplier
         ' accounts join the statement. Zero IDs and duplicates are skipped.
         If partyID > 0 Then
-            Dim parties = VelratoPartyService.ReadParties(cs)
+            Dim parties = SilaPartyService.ReadParties(cs)
             For Each r As DataRow In parties.Rows
                 If parties.Columns.Contains("PartyID") AndAlso Convert.ToInt64(r("PartyID"), System.Globalization.CultureInfo.InvariantCulture) = partyID Then
                     sb.AppendLine("بطاقة الحساب التحليلي: " & DorteNex.TableForModel(SingleRow(parties, r), 1, 800))
@@ -431,18 +431,18 @@ Public NotInheritable Class VelratoAgentDimensionTools
                     Next
                 End If
             Next
-            Dim contacts = VelratoPartyService.LoadContacts(cs, partyID)
+            Dim contacts = SilaPartyService.LoadContacts(cs, partyID)
             If contacts.Rows.Count > 0 Then sb.AppendLine("جهات الاتصال:" & vbLf & DorteNex.TableForModel(contacts, 10, 800))
         Else
             sb.AppendLine("(لا توجد بطاقة موحدة مرتبطة؛ الكشف للحساب نفسه.)")
         End If
-        Dim credit = VelratoPartyService.CreditInfo(cs, TreeID)
+        Dim credit = SilaPartyService.CreditInfo(cs, TreeID)
         If Not String.IsNullOrWhiteSpace(credit) Then sb.AppendLine("الائتمان: " & credit)
         Dim f As DateTime, t As DateTime
         ' With no period given, the statement covers this year.
         DorteNex.PeriodDates(DorteNex.ResolvePeriod(args, "this_year"), f, t, True)
         ' One statement is built across all collected accounts, not one per account.
-        Dim statement = VelratoPartyService.LoadStatement(cs, trees, f, t)
+        Dim statement = SilaPartyService.LoadStatement(cs, trees, f, t)
         sb.AppendLine("الكشف الموحد من " & f.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & " إلى " & t.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & ":")
         sb.AppendLine(DorteNex.TableForModel(statement, 25, 3000))
         Return SilaAgentToolResult.Text(sb.ToString(), statement.Rows.Count)
@@ -458,7 +458,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
         ' The branch scope is looked up only when branches are enabled. Otherwise no branch filter
         ' applies.
         Dim allowed = If(BranchesEnabled(ctx.ConnectionString), AllowedBranches(ctx), Nothing)
-        Dim table = VelratoProjectService.ReadProjects(cs, False, False, 0)
+        Dim table = SilaProjectService.ReadProjects(cs, False, False, 0)
         Dim needle = VelratoCanonicalTerms.NormalizeArabic(DorteNex.Str(args, "search")).ToLowerInvariant()
         Dim out As New DataTable()
         For Each columnName In {"ProjectNo", "ProjectName", "ProjectTypeName", "ProjectStateName", "CustomerName", "ContractValue", "EstimatedCost", "DateStart", "DateFinish", "BranchName"}
@@ -477,7 +477,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
                     Dim branchID = If(IsDBNull(r("BranchID")), CLng(0), Convert.ToInt64(r("BranchID"), System.Globalization.CultureInfo.InvariantCulture))
                     ' A project with no branch, NULL or 0 or less, counts as belonging to the main
                     ' branch.
-                    If branchID <= 0 Then branchID = VelratoBranchSession.MainBranchId(cs)
+                    If branchID <= 0 Then branchID = SilaBranchSession.MainBranchId(cs)
                     If Not allowed.Contains(branchID) Then Continue For
                 End If
                 Dim values As New List(Of Object)()
@@ -503,13 +503,13 @@ Public NotInheritable Class VelratoAgentDimensionTools
         If BranchesEnabled(cs) Then
             Dim allowed = AllowedBranches(ctx)
             If allowed IsNot Nothing Then
-                Dim projects = VelratoProjectService.ReadProjects(cs, False, False, 0)
+                Dim projects = SilaProjectService.ReadProjects(cs, False, False, 0)
                 If Not projects.Columns.Contains("BranchID") Then Throw New InvalidOperationException("Missing project branch scope")
                 ' SingleOrDefault throws if ProjectID repeats, which ends in the generic failure.
                 Dim projectRow As DataRow = projects.AsEnumerable().SingleOrDefault(Function(row) Convert.ToInt64(row("ProjectID"), System.Globalization.CultureInfo.InvariantCulture) = projectID)
                 If projectRow Is Nothing Then Throw New InvalidOperationException("Project not available")
                 Dim issuerBranch = If(IsDBNull(projectRow("BranchID")), CLng(0), Convert.ToInt64(projectRow("BranchID"), System.Globalization.CultureInfo.InvariantCulture))
-                If issuerBranch <= 0 Then issuerBranch = VelratoBranchSession.MainBranchId(cs)
+                If issuerBranch <= 0 Then issuerBranch = SilaBranchSession.MainBranchId(cs)
                 If Not allowed.Contains(issuerBranch) Then Return SilaAgentToolResult.Fail("المشروع خارج نطاق الفروع المسموحة للمستخدم.")
             End If
         End If
@@ -531,13 +531,13 @@ Public NotInheritable Class VelratoAgentDimensionTools
         Dim sb As New Text.StringBuilder()
         sb.AppendLine("كشف المشروع: " & stmt.ProjectName & If(stmt.ProjectNo <> "", " (" & stmt.ProjectNo & ")", "") & " — " & stmt.StateName & " / " & stmt.TypeName)
         If stmt.CustomerName <> "" Then sb.AppendLine("العميل: " & stmt.CustomerName)
-        sb.AppendLine("قيمة العقد: " & VelratoAgentAccountingTools.Fmt(stmt.ContractValue) & If(canRead, " | التكلفة التقديرية: " & VelratoAgentAccountingTools.Fmt(stmt.EstimatedCost), ""))
-        sb.AppendLine("الإيرادات: " & VelratoAgentAccountingTools.Fmt(stmt.Sales) & " | المردودات: " & VelratoAgentAccountingTools.Fmt(stmt.SalesReturns) & " | صافي الإيراد: " & VelratoAgentAccountingTools.Fmt(stmt.NetRevenue))
-        sb.AppendLine("المصروفات: " & VelratoAgentAccountingTools.Fmt(stmt.Expenses) & " | المشتريات: " & VelratoAgentAccountingTools.Fmt(stmt.Purchases))
-        sb.AppendLine("المقبوضات: " & VelratoAgentAccountingTools.Fmt(stmt.Receipts) & " | المدفوعات: " & VelratoAgentAccountingTools.Fmt(stmt.Payments) & " | المستندات: " & stmt.DocumentCount.ToString(Globalization.CultureInfo.InvariantCulture))
+        sb.AppendLine("قيمة العقد: " & SilaAgentAccountingTools.Fmt(stmt.ContractValue) & If(canRead, " | التكلفة التقديرية: " & SilaAgentAccountingTools.Fmt(stmt.EstimatedCost), ""))
+        sb.AppendLine("الإيرادات: " & SilaAgentAccountingTools.Fmt(stmt.Sales) & " | المردودات: " & SilaAgentAccountingTools.Fmt(stmt.SalesReturns) & " | صافي الإيراد: " & SilaAgentAccountingTools.Fmt(stmt.NetRevenue))
+        sb.AppendLine("المصروفات: " & SilaAgentAccountingTools.Fmt(stmt.Expenses) & " | المشتريات: " & SilaAgentAccountingTools.Fmt(stmt.Purchases))
+        sb.AppendLine("المقبوضات: " & SilaAgentAccountingTools.Fmt(stmt.Receipts) & " | المدفوعات: " & SilaAgentAccountingTools.Fmt(stmt.Payments) & " | المستندات: " & stmt.DocumentCount.ToString(Globalization.CultureInfo.InvariantCulture))
         If canRead Then
-            sb.AppendLine("تكلفة المبيعات: " & VelratoAgentAccountingTools.Fmt(stmt.NetCostOfSales) & " | المواد: " & VelratoAgentAccountingTools.Fmt(stmt.NetMaterials) & " | إجمالي التكلفة: " & VelratoAgentAccountingTools.Fmt(stmt.TotalCost))
-            sb.AppendLine("مجمل الربح: " & VelratoAgentAccountingTools.Fmt(stmt.GrossProfit) & " | صافي الربح: " & VelratoAgentAccountingTools.Fmt(stmt.NetProfit) & If(stmt.ProfitMargin.HasValue, " | الهامش: " & stmt.ProfitMargin.Value.ToString(Globalization.CultureInfo.InvariantCulture) & "%", ""))
+            sb.AppendLine("تكلفة المبيعات: " & SilaAgentAccountingTools.Fmt(stmt.NetCostOfSales) & " | المواد: " & SilaAgentAccountingTools.Fmt(stmt.NetMaterials) & " | إجمالي التكلفة: " & SilaAgentAccountingTools.Fmt(stmt.TotalCost))
+            sb.AppendLine("مجمل الربح: " & SilaAgentAccountingTools.Fmt(stmt.GrossProfit) & " | صافي الربح: " & SilaAgentAccountingTools.Fmt(stmt.NetProfit) & If(stmt.ProfitMargin.HasValue, " | الهامش: " & stmt.ProfitMargin.Value.ToString(Globalization.CultureInfo.InvariantCulture) & "%", ""))
         Else
             sb.AppendLine("(التكلفة والأرباح مخفية لهذا المستخدم)")
         End If
@@ -574,10 +574,10 @@ Public NotInheritable Class VelratoAgentDimensionTools
         ' Any report value other than "reconcile" runs the comparison.
         If DorteNex.Str(args, "report").ToLowerInvariant() = "reconcile" Then
             ' Allowed is passed to the service, where Nothing means all branches.
-            table = VelratoBranchReportsService.ReconcileInterBranch(cs, t, allowed)
+            table = SilaBranchReportsService.ReconcileInterBranch(cs, t, allowed)
             title = "مطابقة جاري الفروع حتى " & t.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
         Else
-            table = VelratoBranchReportsService.CompareBranches(cs, f, t, DorteNex.Bool(args, "exclude_interbranch", False), allowed)
+            table = SilaBranchReportsService.CompareBranches(cs, f, t, DorteNex.Bool(args, "exclude_interbranch", False), allowed)
             title = "مقارنة الفروع من " & f.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & " إلى " & t.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
         End If
         ' The same name-based hiding of Cost and Profit columns is used as in the project

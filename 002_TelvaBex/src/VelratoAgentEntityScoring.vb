@@ -101,7 +101,7 @@ Public NotInheritable Class VelratoAgentEntityScoring
         Dim cands As New List(Of Candidate)()
         ' The query is flattened to one line before the digit check, the scoring and the echo
         ' into result text.
-        query = VelratoTreeResolver.OneLine(query)
+        query = SilaTreeResolver.OneLine(query)
 
         If resolution IsNot Nothing AndAlso resolution.IsResolved Then
             Dim er = resolution.ResolvedEntity
@@ -111,7 +111,7 @@ Public NotInheritable Class VelratoAgentEntityScoring
                 String.Equals(er.MatchMode, "exact", StringComparison.OrdinalIgnoreCase),
                 True, query.All(Function(ch) Char.IsDigit(ch)) AndAlso query.Length > 0)
             If resolutionIsSafe Then
-                Return SilaAgentToolResult.Text("FOUND id=" & er.Id.Value.ToString(CultureInfo.InvariantCulture) & " name=" & VelratoTreeResolver.OneLine(er.Name) &
+                Return SilaAgentToolResult.Text("FOUND id=" & er.Id.Value.ToString(CultureInfo.InvariantCulture) & " name=" & SilaTreeResolver.OneLine(er.Name) &
                                 If(String.IsNullOrWhiteSpace(er.Code), "", " code=" & er.Code) & " confidence=1" & WhereLine([where], er.Id.Value), 1)
             End If
             ' المطابقة الرئيسية كاحتواء/اقتراح واحد → وزنها أولًا (لا تُغرق بمنافع الاحتواء) لكن بعتبة
@@ -121,7 +121,7 @@ Public NotInheritable Class VelratoAgentEntityScoring
             ' في حالة «مرشح واحد = احتواء جزئي صحيح»، ارفعها إلى عتبة الاقتراح كي تُقدَّم للمستخدم للتأكيد بدل ردّ مشوَّش.
             ' 90 (وليس الذروة 100) تُبقيها دائمًا في النطاق: 85 ≤ Score < 100.
             If importanceBoost AndAlso IsUniqueContainment(query, er.Name) Then sScore = Math.Max(sScore, 0.90D)
-            cands.Add(New Candidate With {.Id = er.Id.Value, .Name = VelratoTreeResolver.OneLine(er.Name), .Detail = If(er.Code, ""), .Score = sScore})
+            cands.Add(New Candidate With {.Id = er.Id.Value, .Name = SilaTreeResolver.OneLine(er.Name), .Detail = If(er.Code, ""), .Score = sScore})
         End If
         If resolution IsNot Nothing AndAlso resolution.Suggestions IsNot Nothing Then
             For Each s As VelratoSuggestionOption In resolution.Suggestions
@@ -129,7 +129,7 @@ Public NotInheritable Class VelratoAgentEntityScoring
                 ' Candidates are deduplicated by Id. The resolved entity is added first, so
                 ' its possibly boosted score wins over a suggestion's score.
                 If cands.Any(Function(c) c.Id = s.EntityId) Then Continue For
-                cands.Add(New Candidate With {.Id = s.EntityId, .Name = VelratoTreeResolver.OneLine(s.Label), .Detail = If(s.SecondaryLabel, ""), .Score = ScoreOneLine(query, s.Label)})
+                cands.Add(New Candidate With {.Id = s.EntityId, .Name = SilaTreeResolver.OneLine(s.Label), .Detail = If(s.SecondaryLabel, ""), .Score = ScoreOneLine(query, s.Label)})
             Next
         End If
 
@@ -164,7 +164,7 @@ Public NotInheritable Class VelratoAgentEntityScoring
     End Function
 
     Private Shared Function ScoreOneLine(query As String, name As String) As Decimal
-        Return Score(query, VelratoTreeResolver.OneLine(name))
+        Return Score(query, SilaTreeResolver.OneLine(name))
     End Function
 
     Private Shared Function WhereLine(where As IDictionary(Of Integer, String), id As Integer) As String
@@ -179,7 +179,7 @@ Public NotInheritable Class VelratoAgentEntityScoring
     ''' </summary>
     Public Shared Function IsUniqueContainment(query As String, name As String) As Boolean
         Dim q As String = Normalize(query)
-        Dim nm As String = Normalize(VelratoTreeResolver.OneLine(name))
+        Dim nm As String = Normalize(SilaTreeResolver.OneLine(name))
         ' Queries shorter than 3 letters, ignoring spaces, never count as containment.
         If (q.Replace(" ", "")).Length < 3 OrElse nm = "" Then Return False
         Dim nsWords() As String = nm.Split(" "c)

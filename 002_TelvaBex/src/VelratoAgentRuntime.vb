@@ -54,17 +54,17 @@ Public NotInheritable Class VelratoAgentRuntime
         Dim session As SilaTelegramAuthSession = Nothing
         ' No command is handled for a chat without an authenticated session; it falls through as
         ' ordinary text.
-        If Not VelratoTelegramAuthService.TryGetAuthenticatedSession(chatId, session, logContext) Then Return False
+        If Not SilaTelegramAuthService.TryGetAuthenticatedSession(chatId, session, logContext) Then Return False
 
         Select Case cmd
             Case "/new", "/جديد"
                 ' بدء محادثة جديدة بلا سجلّ.
-                VelratoAgentConversationStore.CloseConversation(chatId, session.UserNo)
-                VelratoAiSessionStore.RemovePendingPlansByChat(chatId, logContext) ' لتفادي بقاء أثر دورة سابقة
+                SilaAgentConversationStore.CloseConversation(chatId, session.UserNo)
+                SilaAiSessionStore.RemovePendingPlansByChat(chatId, logContext) ' لتفادي بقاء أثر دورة سابقة
                 result = SilaProcessResult.CreateSuccess("بدأنا محادثة جديدة. ما الذي تريد معرفته؟", "", 0, "agent_command", "", "", "", "application/pdf")
                 Return True
             Case "/forget", "/انسى"
-                VelratoAgentConversationStore.ForgetUser(chatId, session.UserNo)
+                SilaAgentConversationStore.ForgetUser(chatId, session.UserNo)
                 result = SilaProcessResult.CreateSuccess("تم حذف ذاكرة محادثاتك وتفضيلاتك المحفوظة لدى المساعد.", "", 0, "agent_command", "", "", "", "application/pdf")
                 Return True
             Case "/mode", "/agent"
@@ -93,7 +93,7 @@ Public NotInheritable Class VelratoAgentRuntime
                     result = SilaProcessResult.CreateFailure("اكتب الأمر مع رقم معرّف Telegram، مثل: " & cmd & " 123456789", "")
                     Return True
                 End If
-                Dim affected As Integer = VelratoTelegramAccessGuard.SetBindingStatus(telegramUserId, If(cmd = "/approve", "approved", "blocked"), session.UserNo)
+                Dim affected As Integer = SilaTelegramAccessGuard.SetBindingStatus(telegramUserId, If(cmd = "/approve", "approved", "blocked"), session.UserNo)
                 ' Zero affected rows means the id has no binding row.
                 result = SilaProcessResult.CreateSuccess(If(affected > 0, If(cmd = "/approve", "تم اعتماد المعرّف ", "تم إيقاف المعرّف ") & telegramUserId.ToString(Globalization.CultureInfo.InvariantCulture) & ".", "لم أجد هذا المعرّف في سجل مستخدمي البوت."), "", affected, "agent_command", "", "", "", "application/pdf")
                 Return True
@@ -294,11 +294,11 @@ Public NotInheritable Class VelratoAgentRuntime
         Return "المحرك: alronor AI (Claude " & If(VelratoAiProviderSettings.ProviderName = "claude", "بمفتاح الشركة", "عبر خدمة alronor السحابية") & ")" &
             ChrW(10) & "اختيار النموذج: " & modeName &
             ChrW(10) & "الاستعلام الحر: " & If(VelratoAiProviderSettings.FreeSqlDisabled, "مغلق", "للمدير ومن تملك مجموعته الصلاحية") &
-            ChrW(10) & "الذاكرة الدائمة: " & If(VelratoAgentConversationStore.IsReady(), "جاهزة", "غير مثبتة (تحتاج تحديث قاعدة البيانات)")
+            ChrW(10) & "الذاكرة الدائمة: " & If(SilaAgentConversationStore.IsReady(), "جاهزة", "غير مثبتة (تحتاج تحديث قاعدة البيانات)")
     End Function
 
     Private Shared Function DescribeBindings() As String
-        Dim dt As DataTable = VelratoTelegramAccessGuard.ListBindings(False)
+        Dim dt As DataTable = SilaTelegramAccessGuard.ListBindings(False)
         If dt Is Nothing OrElse dt.Rows.Count = 0 Then Return "لا توجد معرّفات Telegram مسجلة بعد (أو جدول الربط غير مثبت)."
 
         Dim sb As New Text.StringBuilder()
@@ -321,7 +321,7 @@ Public NotInheritable Class VelratoAgentRuntime
     End Sub
 
     Private Shared Sub WriteEvent(name As String, details As Dictionary(Of String, Object))
-        VelratoAiRuntimeLogger.WriteRuntimeEvent(name, "", details)
+        SilaAiRuntimeLogger.WriteRuntimeEvent(name, "", details)
     End Sub
 
     ' Generic helper — kept independent of Agent methods

@@ -254,7 +254,7 @@ Public NotInheritable Class VelratoAiCapabilities
     ''' The set ignores case, which the "tool:" check in Available relies on.
     ''' </summary>
     Private Shared Function ToolNames(ctx As SilaAgentToolContext) As HashSet(Of String)
-        Return New HashSet(Of String)(VelratoAiTools.ForContext(ctx).Select(Function(t) t.Name), StringComparer.OrdinalIgnoreCase)
+        Return New HashSet(Of String)(SilaAiTools.ForContext(ctx).Select(Function(t) t.Name), StringComparer.OrdinalIgnoreCase)
     End Function
 
     ''' <summary>
@@ -315,10 +315,10 @@ Public NotInheritable Class VelratoAiCapabilities
         Return New SilaAgentTool With {
             .Name = "my_capabilities",
             .Description = "ما أستطيعه أنا (سيلا AI) لهذا المستخدم فعلًا، في جزء من النظام أو في كل الأجزاء، بعد صلاحياته وترخيصه. استعملها لكل سؤال «ماذا تستطيع؟ ماذا تفعل في المبيعات/المخزون/هذه الشاشة؟ ما مزاياك؟». أجب منها حرفيًا بالأمثلة، ولا تَعِد بشيء ليس فيها.",
-            .Schema = VelratoAgentText.ObjectSchema({
-                VelratoAgentText.Prop("area", "string", "الجزء: " & String.Join("، ", Areas.Select(Function(a) a.Key & " (" & a.Title & ")")) & "، أو فارغ للكل، أو مسار الشاشة.", Nothing)
+            .Schema = SilaAgentText.ObjectSchema({
+                SilaAgentText.Prop("area", "string", "الجزء: " & String.Join("، ", Areas.Select(Function(a) a.Key & " (" & a.Title & ")")) & "، أو فارغ للكل، أو مسار الشاشة.", Nothing)
             }, New String() {}),
-            .Handler = Function(ctx, args) Task.FromResult(Describe(ctx, VelratoAgentText.[Str](args, "area")))
+            .Handler = Function(ctx, args) Task.FromResult(Describe(ctx, SilaAgentText.[Str](args, "area")))
         }
     End Function
 

@@ -81,8 +81,8 @@ Public NotInheritable Class VelratoAiCompanyMemory
         ' their own UserNo.
         Dim [shared] As Boolean = (ctx.Session.GroupNo = 1)
         Dim ok As Boolean = If([shared],
-            VelratoAgentConversationStore.SaveCompanyPreference(ctx.Session.UserNo, key, fact),
-            VelratoAgentConversationStore.SavePreference(ctx.Session.UserNo, key, fact))
+            SilaAgentConversationStore.SaveCompanyPreference(ctx.Session.UserNo, key, fact),
+            SilaAgentConversationStore.SavePreference(ctx.Session.UserNo, key, fact))
         ' Every false return from the store gets this message.
         If Not ok Then Return SilaAgentToolResult.Fail("تعذر الحفظ الآن (جداول ذاكرة المساعد غير مثبتة في هذه القاعدة).")
         ' The bracketed tail is an instruction to the model, not text for the user.
@@ -95,9 +95,9 @@ Public NotInheritable Class VelratoAiCompanyMemory
         If key = "" Then Return SilaAgentToolResult.Fail("حدد topic.")
         ' The caller's own fact is always tried first; for GroupNo 1 the company fact with the
         ' same topic is removed too, so one call can clear both.
-        Dim removedMine As Boolean = VelratoAgentConversationStore.RemovePreference(ctx.Session.UserNo, ctx.Session.UserNo, key)
+        Dim removedMine As Boolean = SilaAgentConversationStore.RemovePreference(ctx.Session.UserNo, ctx.Session.UserNo, key)
         Dim removedShared As Boolean = (ctx.Session.GroupNo = 1) AndAlso
-            VelratoAgentConversationStore.RemovePreference(0, ctx.Session.UserNo, key)
+            SilaAgentConversationStore.RemovePreference(0, ctx.Session.UserNo, key)
         If removedMine OrElse removedShared Then
             ' Safe to strip the prefix because TopicKey always adds it to a non-empty key.
             Return SilaAgentToolResult.Text("حُذفت الحقيقة «" & key.Substring(FactPrefix.Length) & "» من الذاكرة.", 0)
@@ -112,7 +112,7 @@ Public NotInheritable Class VelratoAiCompanyMemory
             ' When the table is missing, the OBJECT_ID branch returns an empty result with the
             ' same columns instead of an error. "UserNo DESC" puts the user's rows before
             ' company rows (UserNo 0).
-            Dim dt As DataTable = VelratoSqlExecutor.ExecuteLookup(
+            Dim dt As DataTable = SilaSqlExecutor.ExecuteLookup(
                 "IF OBJECT_ID(N'dbo.TblTelegramUserPreference',N'U') IS NULL " &
                 "SELECT CAST(0 AS int) AS UserNo, N'' AS PrefKey, N'' AS PrefValue WHERE 1=0 " &
                 "ELSE SELECT TOP (" & 80.ToString(CultureInfo.InvariantCulture) &

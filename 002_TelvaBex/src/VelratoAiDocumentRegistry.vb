@@ -130,20 +130,20 @@ Friend NotInheritable Class VelratoAiDocumentRegistry
         Select Case kind.DocumentType
             ' Types 8, 9, 12, 19 and 20 share the receipt key scheme.
             Case 8, 9, 12, 19, 20
-                Return VelratoPermissionCatalog.ReceiptPermissionKey(kind.DocumentType, action)
+                Return SilaPermissionCatalog.ReceiptPermissionKey(kind.DocumentType, action)
             Case 11
                 ' action must not be Nothing here. Journal and count memo keys return empty when
                 ' they are not in the catalog, which denies the action, while type 25 keys are
                 ' returned without that check.
                 Dim k = "accounting.journal." & action.ToLowerInvariant()
-                Return If(VelratoPermissionCatalog.Find(k) Is Nothing, "", k)
+                Return If(SilaPermissionCatalog.Find(k) Is Nothing, "", k)
             Case 25
                 Return "accounting.financialtxn." & action.ToLowerInvariant()
             Case 24
                 Dim k = "inventory.countmemo." & action.ToLowerInvariant()
-                Return If(VelratoPermissionCatalog.Find(k) Is Nothing, "", k)
+                Return If(SilaPermissionCatalog.Find(k) Is Nothing, "", k)
             Case Else
-                Return VelratoPermissionCatalog.DocumentPermissionKey(
+                Return SilaPermissionCatalog.DocumentPermissionKey(
                     kind.DocumentType, action)
         End Select
     End Function
@@ -167,7 +167,7 @@ Friend NotInheritable Class VelratoAiDocumentRegistry
             ByVal session As SilaTelegramAuthSession,
             ByVal kind As VelratoAiDocKind) As String
         ' An empty result means creation is allowed.
-        Return Denial(session, kind, AddressOf VelratoAiAccess.Can)
+        Return Denial(session, kind, AddressOf SilaAiAccess.Can)
     End Function
 
     ''' <summary>بوابة القوائم: ممنوع = لا يظهر في قائمة التنفيذ.</summary>
@@ -176,7 +176,7 @@ Friend NotInheritable Class VelratoAiDocumentRegistry
             ByVal kind As VelratoAiDocKind) As String
         ' Runs the same checks as CreateDenial, but each permission goes through CanListed instead
         ' of Can.
-        Return Denial(session, kind, AddressOf VelratoAiAccess.CanListed)
+        Return Denial(session, kind, AddressOf SilaAiAccess.CanListed)
     End Function
 
     Private Shared Function Denial(
@@ -231,7 +231,7 @@ Friend NotInheritable Class VelratoAiDocumentRegistry
         ' right gets False.
         If CreateDenial(session, kind) <> "" Then Return False
         Dim key = PermissionKey(kind, "approve")
-        Return key <> "" AndAlso VelratoAiAccess.Can(session, key)
+        Return key <> "" AndAlso SilaAiAccess.Can(session, key)
     End Function
 
     ''' <summary>
@@ -243,7 +243,7 @@ Friend NotInheritable Class VelratoAiDocumentRegistry
         Try
             ' The column read sits inside sp_executesql because a missing column in the same batch
             ' would fail the whole statement at compile time. The outer branch returns 1 instead.
-            Dim dt = VelratoSqlExecutor.ExecuteLookup(
+            Dim dt = SilaSqlExecutor.ExecuteLookup(
                 "IF COL_LENGTH(N'dbo.TblProgSetting',N'VelratoAiDocumentMode') " &
                 "IS NULL SELECT 1 AS M ELSE EXEC sys.sp_executesql " &
                 "N'SELECT TOP(1) ISNULL(VelratoAiDocumentMode,1) AS M FROM " &

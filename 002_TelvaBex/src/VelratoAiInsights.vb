@@ -50,7 +50,7 @@ Public NotInheritable Class VelratoAiInsights
     Private Shared Function Run(ctx As SilaAgentToolContext, args As JObject) As SilaAgentToolResult
         Dim kind As String = DorteNex.Str(args, "document").ToLowerInvariant()
         Dim account As Long = DorteNex.Int(args, "account_id", 0)
-        Dim amount As Decimal = VelratoAiTools.DecimalArg(args, "amount")
+        Dim amount As Decimal = SilaAiTools.DecimalArg(args, "amount")
         Dim onDate As Date = Date.Today
         Dim parsedDate As Date
         ' Only the exact yyyy-MM-dd form is accepted. Anything else silently keeps today as
@@ -154,7 +154,7 @@ Public NotInheritable Class VelratoAiInsights
             "   AND q.TreeID=@a AND (ABS(ISNULL(q.ma,0)-@m)<=@tol OR ABS(ISNULL(q.da,0)-@m)<=@tol)" &
             "   AND n.DocumentDate BETWEEN @f AND @t" &
             ") x ORDER BY x.DocumentDate DESC"
-        Dim table As DataTable = VelratoSqlExecutor.ExecuteLookup(sql, New SqlParameter() {
+        Dim table As DataTable = SilaSqlExecutor.ExecuteLookup(sql, New SqlParameter() {
             New SqlParameter("@a", SqlDbType.BigInt) With {.Value = account},
             New SqlParameter("@m", SqlDbType.Decimal) With {.Value = amount, .Precision = 18, .Scale = 3},
             New SqlParameter("@tol", SqlDbType.Decimal) With {.Value = tolerance, .Precision = 18, .Scale = 3},
@@ -170,7 +170,7 @@ Public NotInheritable Class VelratoAiInsights
             Dim sheetId As Integer = Convert.ToInt32(row("SheetId"), CultureInfo.InvariantCulture)
             ' Matches on sheets the user may not use are skipped, so the result only shows
             ' documents from permitted books.
-            If Not VelratoPermissionService.CanUseSheetForCurrentContext(
+            If Not SilaPermissionService.CanUseSheetForCurrentContext(
                     sheetId, If(ctx Is Nothing, Nothing, ctx.LogContext)) Then Continue For
             result.Add(New Similar() With {
                 .Kind = Convert.ToString(row("Kind"), CultureInfo.InvariantCulture),
@@ -213,11 +213,11 @@ Public NotInheritable Class VelratoAiInsights
         ' The first row on a permitted sheet is returned. A "journal" kind builds no query, so
         ' the lookup always returns Nothing.
         For Each sql As String In queries
-            Dim table As DataTable = VelratoSqlExecutor.ExecuteLookup(sql, New SqlParameter() {
+            Dim table As DataTable = SilaSqlExecutor.ExecuteLookup(sql, New SqlParameter() {
                 New SqlParameter("@n", SqlDbType.NVarChar, 50) With {.Value = number}}, ctx.LogContext)
             For Each row As DataRow In table.Rows
                 Dim sheetId As Integer = Convert.ToInt32(row("SheetId"), CultureInfo.InvariantCulture)
-                If Not VelratoPermissionService.CanUseSheetForCurrentContext(sheetId, ctx.LogContext) Then Continue For
+                If Not SilaPermissionService.CanUseSheetForCurrentContext(sheetId, ctx.LogContext) Then Continue For
                 Return New Similar() With {
                     .Kind = Convert.ToString(row("Kind"), CultureInfo.InvariantCulture),
                     .DocId = Convert.ToInt64(row("DocId"), CultureInfo.InvariantCulture),
@@ -240,7 +240,7 @@ Public NotInheritable Class VelratoAiInsights
 
     Private Shared Function AccountName(account As Long) As String
         Try
-            Dim table As DataTable = VelratoSqlExecutor.ExecuteLookup(
+            Dim table As DataTable = SilaSqlExecutor.ExecuteLookup(
                 "SELECT TOP (1) ISNULL(TreeName,N'') AS N FROM dbo.TblTree WHERE TreeID=@a",
                 New SqlParameter() {New SqlParameter("@a", SqlDbType.BigInt) With {.Value = account}}, Nothing)
             ' The name is returned only when exactly one row comes back. Otherwise the result

@@ -38,7 +38,7 @@ Public NotInheritable Class VelratoAiSettingsStatus
         Try
             ' The column check plus EXEC keep the batch compiling where BarVelratoAi does not
             ' exist yet. In that case -1 means the database needs updating.
-            Dim t As DataTable = VelratoSqlExecutor.ExecuteLookup(
+            Dim t As DataTable = SilaSqlExecutor.ExecuteLookup(
                 "IF COL_LENGTH(N'dbo.TblSecurity', N'BarVelratoAi') IS NULL SELECT CAST(-1 AS int) AS Groups" & vbCrLf &
                 "ELSE EXEC(N'SELECT COUNT(*) AS Groups FROM dbo.TblSecurity WHERE ISNULL(BarVelratoAi,0)<>0')",
                 New SqlParameter() {}, Nothing)
@@ -51,10 +51,10 @@ Public NotInheritable Class VelratoAiSettingsStatus
         End Try
 
         Try
-            Dim clientId As String = VelratoAiQuotaService.ResolveClientId()
+            Dim clientId As String = SilaAiQuotaService.ResolveClientId()
             ' sp_executesql lets missing usage or quota tables leave the defaults in place: cost 0
             ' and a NULL limit. "Today" is the database server's GETDATE date.
-            Dim t As DataTable = VelratoSqlExecutor.ExecuteLookup(
+            Dim t As DataTable = SilaSqlExecutor.ExecuteLookup(
                 "DECLARE @cost decimal(18,6) = 0, @limit decimal(18,6) = NULL;" & vbCrLf &
                 "IF OBJECT_ID(N'dbo.VelratoAiClientDailyUsage', N'U') IS NOT NULL" & vbCrLf &
                 "    EXEC sys.sp_executesql N'SELECT @c = ISNULL(SUM(TotalCostUsd),0) FROM dbo.VelratoAiClientDailyUsage WHERE ClientID = @id AND UsageDate = CAST(GETDATE() AS date)'," & vbCrLf &

@@ -43,8 +43,8 @@ Public NotInheritable Class VelratoAiWorkOrders
                 DorteNex.Prop("cost_center_id", "integer", "مركز التكلفة (find_cost_center) إن طلبه المستخدم أو ألزمته الإعدادات.", Nothing),
                 DorteNex.Prop("replace_draft_id", "string", "لتعديل بطاقة معروضة: معرّفها.", Nothing)},
                 New String() {"type"}),
-            .Kind = VelratoAgentToolKind.ConfirmRequired,
-            .IsAvailable = Function(ctx) Licensed() AndAlso VelratoAiAccess.CanListed(ctx.Session, "workorders.order.create"),
+            .Kind = SilaAgentToolKind.ConfirmRequired,
+            .IsAvailable = Function(ctx) Licensed() AndAlso SilaAiAccess.CanListed(ctx.Session, "workorders.order.create"),
             .Handler = Function(ctx, args) Task.FromResult(Prepare(ctx, args))
         }
     End Function
@@ -74,7 +74,7 @@ Public NotInheritable Class VelratoAiWorkOrders
         If type = "industrial" Then
             ' صناعي: المنتج المصنّع بوحدته + الكمية.
             Dim itemId = DorteNex.Int(args, "item_id", 0L)
-            Dim quantity = VelratoAiTools.DecimalArg(args, "quantity")
+            Dim quantity = SilaAiTools.DecimalArg(args, "quantity")
             If itemId <= 0 OrElse quantity <= 0D Then
                 Return SilaAgentToolResult.Fail("الأمر الصناعي يحتاج المنتج (item_id) والكمية.")
             End If
@@ -82,7 +82,7 @@ Public NotInheritable Class VelratoAiWorkOrders
             ' Deleted items, items whose ItemType is '1' and units with a non-positive factor
             ' are excluded. Without unit_id, the default unit wins, then the smallest factor,
             ' then the lowest UnitID. @u is always sent but only used when unit_id > 0.
-            Dim iRows = VelratoSqlExecutor.ExecuteLookup(
+            Dim iRows = SilaSqlExecutor.ExecuteLookup(
                 "SELECT TOP(1) u.UnitID,u.UnitName,u.UnitKmia,i.ItemName " &
                 "FROM dbo.TblUnity u JOIN dbo.TblItem i ON i.ItemID=u.ItemID " &
                 "WHERE u.ItemID=@i AND u.UnitKmia>0 AND ISNULL(i.Del,0)=0 AND ISNULL(i.ItemType,N'')<>N'1'" &
@@ -108,7 +108,7 @@ Public NotInheritable Class VelratoAiWorkOrders
             ' خدمي: حساب عميل اختياري كما في الشاشة — لا نشترطه هنا ولا نسأل عنه إن لم يذكره المستخدم.
             Dim cust = DorteNex.Int(args, "customer_id", 0L)
             If cust > 0L Then
-                Dim cRows = VelratoSqlExecutor.ExecuteLookup(
+                Dim cRows = SilaSqlExecutor.ExecuteLookup(
                     "SELECT TOP(1) ISNULL(TreeName,N'') N FROM dbo.TblTree WHERE TreeID=@a AND ISNULL(Del,0)<>1",
                     New SqlParameter() {New SqlParameter("@a", SqlDbType.BigInt) With {.Value = cust}}, Nothing)
                 ' Deleted accounts (Del = 1) are rejected.
@@ -140,7 +140,7 @@ Public NotInheritable Class VelratoAiWorkOrders
         Dim replaceId As Guid
         ' A missing or unparsable id leaves replaceId as Guid.Empty.
         Guid.TryParse(DorteNex.Str(args, "replace_draft_id"), replaceId)
-        Dim entry As New VelratoAiPendingDraftStore.Entry() With {
+        Dim entry As New SilaAiPendingDraftStore.Entry() With {
             .DraftId = Guid.NewGuid(),
             .ChatId = ctx.ChatId,
             .UserNo = ctx.Session.UserNo,
@@ -148,7 +148,7 @@ Public NotInheritable Class VelratoAiWorkOrders
             .Batch = New JObject() From {{"v", 1}, {"kind", "work_order"}, {"order", order}},
             .Summary = If(type = "industrial", "أمر عمل صناعي: " & order.Value(Of String)("item_name"), "أمر عمل خدمي")
         }
-        VelratoAiPendingDraftStore.Save(entry, replaceId)
+        SilaAiPendingDraftStore.Save(entry, replaceId)
 
         Dim sb As New StringBuilder()
         sb.AppendLine("**فتح " & If(type = "industrial", "أمر عمل صناعي", "أمر عمل خدمي") & "** (يُحفظ «معلّقًا»)")
@@ -189,13 +189,13 @@ Public NotInheritable Class VelratoAiWorkOrders
         ' When a cost centre is given, only its existence is checked and the company setting
         ' is not read. The count must be exactly 1.
         If costCenter > 0L Then
-            Return If(Convert.ToInt32(VelratoSqlExecutor.ExecuteLookup(
+            Return If(Convert.ToInt32(SilaSqlExecutor.ExecuteLookup(
                 "SELECT COUNT(*) N FROM dbo.TblTreeCost WHERE TreeCostID=@t AND ISNULL(Del,0)<>1",
                 New SqlParameter() {New SqlParameter("@t", SqlDbType.BigInt) With {.Value = costCenter}},
                 Nothing).Rows(0)("N"),
                 Globalization.CultureInfo.InvariantCulture) = 1, "", "مركز التكلفة غير موجود (find_cost_center).")
         End If
-        Dim [set] = VelratoSqlExecutor.ExecuteLookup(
+        Dim [set] = SilaSqlExecutor.ExecuteLookup(
             "SELECT TOP(1) ISNULL(EnterTreeCost,0) E FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0) IN (@g,0) " &
             "ORDER BY CASE WHEN ISNULL(ProgGroupNo,0)=@g AND @g<>0 THEN 0 ELSE 1 END",
             New SqlParameter() {New SqlParameter("@g", SqlDbType.Int) With {.Value = session.GroupNo}},
@@ -207,7 +207,7 @@ Public NotInheritable Class VelratoAiWorkOrders
         Try : centersLicensed = VelratoModuleAccessService.ScopeAvailable("CostCenters") : Catch : centersLicensed = False : End Try
         ' With the setting on and no cost centre given, this passes only when CostCenters is
         ' licensed and the user's ChangeTreeCost value is non-zero.
-        Return If(centersLicensed AndAlso VelratoTelegramAuthService.GetSecurityValue(session, "ChangeTreeCost", 0) <> 0, "",
+        Return If(centersLicensed AndAlso SilaTelegramAuthService.GetSecurityValue(session, "ChangeTreeCost", 0) <> 0, "",
                   "إعدادات الشركة تلزم مركز التكلفة لأمر العمل؛ اختره (cost_center_id بـ find_cost_center) أو افتح الأمر من الشاشة.")
     End Function
 
@@ -225,14 +225,14 @@ Public NotInheritable Class VelratoAiWorkOrders
             Return SilaProcessResult.CreateFailure("زر غير صالح.", "")
         End If
         ' The lookup is keyed by chat and user as well as the draft id.
-        Dim entry = VelratoAiPendingDraftStore.TryGet(draftId, chatId, session.UserNo, False)
+        Dim entry = SilaAiPendingDraftStore.TryGet(draftId, chatId, session.UserNo, False)
         ' The kind check stops drafts made by other tools from being executed here.
         If entry Is Nothing OrElse entry.Batch.Value(Of String)("kind") <> "work_order" Then
             Return SilaProcessResult.CreateFailure("انتهت هذه البطاقة أو نُفذت. اطلبها من جديد إن لزم.", "")
         End If
 
         If parts(0) = "cancel" Then
-            VelratoAiPendingDraftStore.Update(entry, "cancelled", Nothing)
+            SilaAiPendingDraftStore.Update(entry, "cancelled", Nothing)
             Return SilaProcessResult.CreateSuccess("ألغيتُ؛ لم يُفتح أمر عمل.", "", 0,
                 "silaai_work_order_cancelled", "", "", "", "application/pdf")
         End If
@@ -241,7 +241,7 @@ Public NotInheritable Class VelratoAiWorkOrders
         ' Licence and permission are checked again because the button can be pressed long
         ' after the card was prepared.
         If Not Licensed() Then Return SilaProcessResult.CreateFailure("ترخيص الشركة لا يشمل «أوامر العمل» أو نشاطها ليس صناعيًا.", "")
-        If Not VelratoAiAccess.Can(session, "workorders.order.create") Then
+        If Not SilaAiAccess.Can(session, "workorders.order.create") Then
             Return SilaProcessResult.CreateFailure("ليس لديك صلاحية حفظ أمر العمل.", "")
         End If
         Dim order = DirectCast(entry.Batch("order"), JObject)
@@ -252,10 +252,10 @@ Public NotInheritable Class VelratoAiWorkOrders
         Try
             ' Create runs on the executor's connection string, not the one from the tool
             ' context.
-            Dim created = Create(VelratoSqlExecutor.GetConnectionString(), session, order)
-            VelratoAiPendingDraftStore.Update(entry, "saved", New JObject() From {{"work_order_id", created.Item1}})
+            Dim created = Create(SilaSqlExecutor.GetConnectionString(), session, order)
+            SilaAiPendingDraftStore.Update(entry, "saved", New JObject() From {{"work_order_id", created.Item1}})
             ' سجل عمليات سيلا AI.
-            VelratoAiWebDocumentRunner.WriteAssistantHistory(VelratoSqlExecutor.GetConnectionString(), session.UserNo, 7777L, created.Item1, "حفظ معلّق من سيلا AI", "فتح أمر العمل رقم [" & created.Item2 & "]")
+            SilaAiWebDocumentRunner.WriteAssistantHistory(SilaSqlExecutor.GetConnectionString(), session.UserNo, 7777L, created.Item1, "حفظ معلّق من سيلا AI", "فتح أمر العمل رقم [" & created.Item2 & "]")
             Return SilaProcessResult.CreateSuccess(
                 "فُتح «" & created.Item3 & "» رقم " & created.Item2 & " — «معلّق». تجده في شاشة «أوامر العمل».",
                 "", 1, "silaai_work_order_opened", "", "", "", "application/pdf")
@@ -293,7 +293,7 @@ Public NotInheritable Class VelratoAiWorkOrders
                     ' The "WO" family numbering gets a fallback that derives the next serial
                     ' from the most recent type-7777 DocumentNo, plus a query over the last
                     ' 300 numbers.
-                    Dim documentNo = VelratoBranchNumbering.FamilyNumber(cn, tx, "WO",
+                    Dim documentNo = SilaBranchNumbering.FamilyNumber(cn, tx, "WO",
                         Function() TelvaBexModule.GetNextSerial(Convert.ToString(VelratoStoreRepository.Scalar(cn, tx, "SELECT TOP(1) DocumentNo FROM dbo.TblGarmetraAmal WITH(UPDLOCK,HOLDLOCK) WHERE DocumentType=7777 ORDER BY GarmetraAmalID DESC"), Globalization.CultureInfo.InvariantCulture)),
                         "SELECT TOP(300) DocumentNo FROM dbo.TblGarmetraAmal WHERE DocumentType=7777 ORDER BY GarmetraAmalID DESC", 0L)
                     ' If no document number can be derived, the numeric id is used as the

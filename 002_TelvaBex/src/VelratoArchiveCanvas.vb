@@ -32,7 +32,7 @@ Public Class VelratoArchiveCanvas : Inherits DevExpress.XtraEditors.PanelControl
     Protected Overrides Sub OnPaint(e As PaintEventArgs)
         MyBase.OnPaint(e)
         If Source IsNot Nothing AndAlso Edits IsNot Nothing Then
-            Using rendered = VelratoArchiveDrawing.Render(Source, Edits)
+            Using rendered = SilaArchiveDrawing.Render(Source, Edits)
                 ' Fit-to-window scale times Zoom, centred and then offset by pan. A 1600×1000 page
                 ' in an 800×600 client gives min(0.5, 0.6) = 0.5, so 800×500 at Zoom 1.
                 Dim scale As Single = Math.Min(CSng(ClientSize.Width) / rendered.Width, CSng(ClientSize.Height) / rendered.Height) * Zoom

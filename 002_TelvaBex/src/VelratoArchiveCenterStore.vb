@@ -62,9 +62,9 @@ Public Class VelratoArchiveCenterStore
             Dim owner = Principal(connection, transaction)
             ' The target folder needs View and Add. Each source folder needs View, Edit and
             ' Delete.
-            VelratoArchiveGeneralAccess.Demand(connection, transaction, owner, targetFolder, SilaArchiveFolderRights.View Or SilaArchiveFolderRights.Add)
+            SilaArchiveGeneralAccess.Demand(connection, transaction, owner, targetFolder, SilaArchiveFolderRights.View Or SilaArchiveFolderRights.Add)
             For Each [file] In selectedFiles
-                VelratoArchiveGeneralAccess.Demand(connection, transaction, owner, [file].DocumentID, SilaArchiveFolderRights.View Or SilaArchiveFolderRights.Edit Or SilaArchiveFolderRights.Delete)
+                SilaArchiveGeneralAccess.Demand(connection, transaction, owner, [file].DocumentID, SilaArchiveFolderRights.View Or SilaArchiveFolderRights.Edit Or SilaArchiveFolderRights.Delete)
                 ' The source-folder condition confirms the file is still where the caller checked
                 ' it. Any count other than 1 throws before Commit, so the whole batch is rolled
                 ' back.
@@ -88,7 +88,7 @@ Public Class VelratoArchiveCenterStore
     Public Function ReadFolderAccess(folder As Long) As DataTable
         Using connection = OpenConnection()
             Dim owner = Principal(connection, Nothing)
-            VelratoArchiveGeneralAccess.Demand(connection, Nothing, owner, folder, SilaArchiveFolderRights.Manage)
+            SilaArchiveGeneralAccess.Demand(connection, Nothing, owner, folder, SilaArchiveFolderRights.Manage)
             Dim catalog = Columns(connection, Nothing)
             ' Schemas without GroupName fall back to the group number as text.
             Dim groupName = If(Has(catalog, "TblSecurity", "GroupName"), "s.GroupName", "CONVERT(nvarchar(40),s.GroupNo)")
@@ -123,7 +123,7 @@ Public Class VelratoArchiveCenterStore
         Using connection = OpenConnection()
             ' A folder counts only if it is also visible, because View is always added to the
             ' requested right.
-            Return VelratoArchiveGeneralAccess.AllowedFolders(connection, Nothing, Principal(connection, Nothing), right Or SilaArchiveFolderRights.View).AsEnumerable().Any(Function(row) CType(row("FolderID"), Long) = folder)
+            Return SilaArchiveGeneralAccess.AllowedFolders(connection, Nothing, Principal(connection, Nothing), right Or SilaArchiveFolderRights.View).AsEnumerable().Any(Function(row) CType(row("FolderID"), Long) = folder)
         End Using
     End Function
     ''' <summary>New root folders remain a narrow administrative acquisition path.</summary>
@@ -136,7 +136,7 @@ Public Class VelratoArchiveCenterStore
     Public Function RequestIndex(files As IEnumerable(Of VelratoArchiveFileRef), Optional priority As Integer = 0) As Integer
         Using check = OpenConnection()
             ' Content indexing is refused up front when Full-Text is not installed.
-            If Not VelratoArchiveCenterSchema.FullTextAvailable(check) Then Throw New InvalidOperationException("بحث المحتوى غير متاح؛ يلزم تجهيز مكوّن Full-Text في قاعدة الشركة. الملفات المحفوظة والبحث بالبيانات متاحان.")
+            If Not SilaArchiveCenterSchema.FullTextAvailable(check) Then Throw New InvalidOperationException("بحث المحتوى غير متاح؛ يلزم تجهيز مكوّن Full-Text في قاعدة الشركة. الملفات المحفوظة والبحث بالبيانات متاحان.")
         End Using
         Dim queued = 0
         For Each requested In files
@@ -202,14 +202,14 @@ Public Class VelratoArchiveCenterStore
     ''' <summary>General and complete-record search over the server-authorized visible population.</summary>
     Public Function Search(request As VelratoArchiveSearchRequest) As VelratoArchiveSearchPage
         ' If the Full-Text engine fails, the same search is repeated with metadata only.
-        Try : Return SearchCore(request, True) : Catch ex As SqlException When VelratoArchiveCenterSchema.IsFullTextFailure(ex) : Return SearchCore(request, False) : End Try
+        Try : Return SearchCore(request, True) : Catch ex As SqlException When SilaArchiveCenterSchema.IsFullTextFailure(ex) : Return SearchCore(request, False) : End Try
     End Function
     Private Function SearchCore(request As VelratoArchiveSearchRequest, allowContent As Boolean) As VelratoArchiveSearchPage
         If request Is Nothing OrElse request.Page < 0 Then Throw New ArgumentException("طلب بحث غير صالح.")
         Dim terms = VelratoArchiveSearchText.Terms(request.Text)
         Using connection = OpenConnection()
             Dim user = Principal(connection, Nothing) : PrepareQuery(connection, user)
-            Dim page As New VelratoArchiveSearchPage With {.ContentSearchAvailable = allowContent AndAlso VelratoArchiveCenterSchema.FullTextAvailable(connection)}
+            Dim page As New VelratoArchiveSearchPage With {.ContentSearchAvailable = allowContent AndAlso SilaArchiveCenterSchema.FullTextAvailable(connection)}
             Dim fullQuery = VelratoArchiveSearchText.FullTextQuery(request.Text), query = page.ContentSearchAvailable AndAlso fullQuery.Length > 0
             ' Punctuation becomes spaces and the term is wrapped in double quotes, so CONTAINS
             ' reads it as a phrase.
@@ -371,7 +371,7 @@ Public Class VelratoArchiveCenterStore
         sessionGuard.Invoke()
         ' When classification is not engaged, no background session is bound. The scope then holds
         ' Nothing, and Dispose does nothing.
-        If Not VelratoDocumentClassificationEngine.IsEngaged(ConnectionString) Then Return New IndexIdentityScope(Me, Nothing)
+        If Not SilaDocumentClassificationEngine.IsEngaged(ConnectionString) Then Return New IndexIdentityScope(Me, Nothing)
         ' The archive runs unattended; evaluation of the document context
         ' permission prior cannot ask, so it is pre-computed natively as a
         ' generation here and carried by the exact background session.
@@ -384,12 +384,12 @@ Public Class VelratoArchiveCenterStore
             level = If(probeUser.Flag("BarTopSecretDocuments"), SilaDocumentClassificationLevel.TopSecret, If(probeUser.Flag("BarConfidentialDocuments"), SilaDocumentClassificationLevel.Confidential, SilaDocumentClassificationLevel.Normal))
         End Using
         sessionGuard.Invoke()
-        Dim background = VelratoDocumentClassificationSession.BindBackground(ConnectionString, UserID, level, generation)
+        Dim background = SilaDocumentClassificationSession.BindBackground(ConnectionString, UserID, level, generation)
         Try
             ' If building the scope throws, the background session just bound is revoked.
             sessionGuard.Invoke() : Return New IndexIdentityScope(New VelratoArchiveCenterStore(background, UserID, licensing, sessionGuard), background)
         Catch
-            VelratoDocumentClassificationSession.Revoke(background) : Throw
+            SilaDocumentClassificationSession.Revoke(background) : Throw
         End Try
     End Function
     ''' <summary>Revokes the bound background session once, on disposal.</summary>
@@ -404,16 +404,16 @@ Public Class VelratoArchiveCenterStore
             ' recorded, not thrown.
             Dim bound = Me.bound : Me.bound = Nothing
             If bound Is Nothing Then Return
-            Try : VelratoDocumentClassificationSession.Revoke(bound) : Catch ex As Exception : VelratoFailureDiagnostics.Capture(ex, "DocumentPrivacy.ArchiveJobEnd", "", Nothing) : End Try
+            Try : SilaDocumentClassificationSession.Revoke(bound) : Catch ex As Exception : VelratoFailureDiagnostics.Capture(ex, "DocumentPrivacy.ArchiveJobEnd", "", Nothing) : End Try
         End Sub
     End Class
     Public Sub EnsureSchema()
-        sessionGuard.Invoke() : VelratoArchiveCenterSchema.Ensure(ConnectionString)
+        sessionGuard.Invoke() : SilaArchiveCenterSchema.Ensure(ConnectionString)
         Dim reviews = New SilaArchiveReviewStore(ConnectionString, 0, 0, UserID, Guid.Empty, Sub(c, tx, action) Principal(c, tx))
         reviews.EnsureSchema()
         ' A Full-Text setup failure is ignored. Search then falls back to metadata, and
         ' RequestIndex refuses.
-        Try : VelratoArchiveCenterSchema.EnsureFullText(ConnectionString) : Catch : End Try
+        Try : SilaArchiveCenterSchema.EnsureFullText(ConnectionString) : Catch : End Try
     End Sub
     Private Shared Function Columns(c As SqlConnection, Optional tx As SqlTransaction = Nothing) As Dictionary(Of String, HashSet(Of String))
         Dim map As New Dictionary(Of String, HashSet(Of String))(StringComparer.OrdinalIgnoreCase), data = VelratoArchiveSql.ArchiveTable(c, tx, "SELECT OBJECT_NAME(object_id) AS TableName,name FROM sys.columns WHERE OBJECT_SCHEMA_NAME(object_id)=N'dbo'")
@@ -460,7 +460,7 @@ Public Class VelratoArchiveCenterStore
     Friend Function AuthorizedSql(c As SqlConnection, user As SilaArchivePrincipal, Optional tx As SqlTransaction = Nothing) As String
         Dim catalog = Columns(c, tx), union As New List(Of String)
         Dim service = If(Has(catalog, "TblScanner", "MedicalServiceID"), "a.MedicalServiceID", "CAST(NULL AS uniqueidentifier)")
-        For Each definition In VelratoArchiveSourceRegistry.Definitions()
+        For Each definition In SilaArchiveSourceRegistry.Definitions()
             If definition.Custom OrElse Not user.Permission(definition.Permission) OrElse (definition.Financial AndAlso Not user.Flag("ShowSarPay")) OrElse Not Has(catalog, definition.Table, definition.IDColumn, "Del") Then Continue For
             If (definition.UsesSheets AndAlso (Not Has(catalog, definition.Table, "DocumentType") OrElse Not Has(catalog, "TblSheet", "SheetID", "DocumentType", "SheetName"))) Then Continue For
             Dim join = " JOIN dbo.[" & definition.Table & "] n ON n.[" & definition.IDColumn & "]=a.DocumentID"
@@ -519,7 +519,7 @@ Public Class VelratoArchiveCenterStore
         ' The temp table belongs to the connection's session. It is recreated each time, so a
         ' reused connection never keeps an older user's folder list.
         Using command As New SqlCommand("IF OBJECT_ID('tempdb..#ArchiveAllowedFolder') IS NOT NULL DROP TABLE #ArchiveAllowedFolder; CREATE TABLE #ArchiveAllowedFolder(FolderID bigint PRIMARY KEY)", c, tx) : command.ExecuteNonQuery() : End Using
-        Dim roots = VelratoArchiveGeneralAccess.AllowedFolders(c, tx, user, SilaArchiveFolderRights.View)
+        Dim roots = SilaArchiveGeneralAccess.AllowedFolders(c, tx, user, SilaArchiveFolderRights.View)
         Using bulk As New SqlBulkCopy(c, SqlBulkCopyOptions.Default, tx) : bulk.DestinationTableName = "#ArchiveAllowedFolder" : bulk.WriteToServer(roots) : End Using
     End Sub
     Friend Function QueryCommand(c As SqlConnection, user As SilaArchivePrincipal, sql As String) As SqlCommand
@@ -543,7 +543,7 @@ Public Class VelratoArchiveCenterStore
         Dim needed = If(action = "Read", SilaArchiveFolderRights.View, If(action = "Add", SilaArchiveFolderRights.Add, If(action = "Delete", SilaArchiveFolderRights.Delete, If(action = "Export", SilaArchiveFolderRights.Export, SilaArchiveFolderRights.Edit))))
         ' General files are decided by folder rights alone, and the scanner checks below are
         ' skipped.
-        If reference.Storage = SilaArchiveStorageKind.General Then VelratoArchiveGeneralAccess.Demand(c, tx, user, reference.DocumentID, needed Or SilaArchiveFolderRights.View) : Return
+        If reference.Storage = SilaArchiveStorageKind.General Then SilaArchiveGeneralAccess.Demand(c, tx, user, reference.DocumentID, needed Or SilaArchiveFolderRights.View) : Return
         PrepareQuery(c, user, tx)
         ' SourceKey must match as well. A file visible under one source cannot be authorized
         ' through another, and the count must be exactly one.
@@ -555,7 +555,7 @@ Public Class VelratoArchiveCenterStore
             If action = "Delete" AndAlso Not user.Flag("ChDeleteHaraka") Then Throw New UnauthorizedAccessException("لا تملك صلاحية الحذف.")
             ' Single throws unless exactly one registry definition has this key. Service files
             ' skip the document approval check.
-            If reference.ServiceID = Guid.Empty Then DemandDocumentWrite(c, tx, user, VelratoArchiveSourceRegistry.Definitions().Single(Function(d) d.Key = reference.SourceKey), reference.DocumentID)
+            If reference.ServiceID = Guid.Empty Then DemandDocumentWrite(c, tx, user, SilaArchiveSourceRegistry.Definitions().Single(Function(d) d.Key = reference.SourceKey), reference.DocumentID)
         End If
     End Sub
     Public Function AllowedRecordFiles(reference As VelratoArchiveFileRef) As HashSet(Of Long)
@@ -583,7 +583,7 @@ Public Class VelratoArchiveCenterStore
                 If result.Storage = SilaArchiveStorageKind.General Then
                     ' The requested action is demanded as given, without adding View as
                     ' AuthorizeScope does.
-                    VelratoArchiveGeneralAccess.Demand(connection, Nothing, user, result.DocumentID, action)
+                    SilaArchiveGeneralAccess.Demand(connection, Nothing, user, result.DocumentID, action)
                 ElseIf action <> SilaArchiveFolderRights.View Then
                     If action = SilaArchiveFolderRights.Delete AndAlso Not user.Flag("ChDeleteHaraka") Then Throw New UnauthorizedAccessException("لا تملك صلاحية الحذف.")
                     If result.ServiceID <> Guid.Empty Then
@@ -593,7 +593,7 @@ Public Class VelratoArchiveCenterStore
                         ' Export is still allowed on a read-only service.
                         If action <> SilaArchiveFolderRights.Export AndAlso execution.IsReadOnly Then Throw New UnauthorizedAccessException("الخدمة للقراءة فقط.")
                     ElseIf action <> SilaArchiveFolderRights.Export Then
-                        Dim definition = VelratoArchiveSourceRegistry.Definitions().Single(Function(x) x.Key = result.SourceKey)
+                        Dim definition = SilaArchiveSourceRegistry.Definitions().Single(Function(x) x.Key = result.SourceKey)
                         Columns(connection, Nothing)
                         DemandDocumentWrite(connection, Nothing, user, definition, result.DocumentID)
                     End If
@@ -690,7 +690,7 @@ Public Class VelratoArchiveCenterStore
                 If parent = 0 Then
                     If Not user.Permission("ChArchiveGeneralManage") Then Throw New UnauthorizedAccessException("لا تملك صلاحية إنشاء مجلد عام رئيسي.")
                 Else
-                    VelratoArchiveGeneralAccess.Demand(connection, transaction, user, parent, SilaArchiveFolderRights.Manage)
+                    SilaArchiveGeneralAccess.Demand(connection, transaction, user, parent, SilaArchiveFolderRights.Manage)
                 End If
                 Dim id As Long
                 ' Root folders never inherit. Child folders inherit by default.
@@ -713,7 +713,7 @@ Public Class VelratoArchiveCenterStore
         Using connection = OpenConnection()
             Using transaction = connection.BeginTransaction(IsolationLevel.Serializable)
                 Dim user = Principal(connection, transaction)
-                VelratoArchiveGeneralAccess.Demand(connection, transaction, user, folder, SilaArchiveFolderRights.Manage)
+                SilaArchiveGeneralAccess.Demand(connection, transaction, user, folder, SilaArchiveFolderRights.Manage)
                 ' Each rights value must fit in the six bits, 0 to 63.
                 If rights.Any(Function(pair) pair.Value < 0 OrElse pair.Value > 63) Then Throw New ArgumentException("صلاحيات المجلد غير صالحة.")
                 ' A root folder can never inherit. The ACL is replaced wholesale, not merged.
@@ -731,7 +731,7 @@ Public Class VelratoArchiveCenterStore
     Public Sub DeleteFolder(folder As Long)
         Using connection = OpenConnection()
             Using transaction = connection.BeginTransaction(IsolationLevel.Serializable)
-                VelratoArchiveGeneralAccess.Demand(connection, transaction, Principal(connection, transaction), folder, SilaArchiveFolderRights.Manage)
+                SilaArchiveGeneralAccess.Demand(connection, transaction, Principal(connection, transaction), folder, SilaArchiveFolderRights.Manage)
                 ' THROW aborts the batch, so only empty folders are deleted. Soft-deleted files
                 ' still count as content.
                 Using command = VelratoArchiveSql.ArchiveCommand(connection, transaction, "IF EXISTS(SELECT 1 FROM dbo.TblGeneralArchiveFolder WHERE ParentID=@folder) OR EXISTS(SELECT 1 FROM dbo.TblGeneralArchiveFile WHERE DocumentID=@folder) THROW 51000,N'انقل الملفات واحذف الفروع أولًا؛ المجلد غير فارغ.',1; DELETE dbo.TblGeneralArchiveAcl WHERE FolderID=@folder; DELETE dbo.TblGeneralArchiveFolder WHERE FolderID=@folder", "@folder", folder) : command.ExecuteNonQuery() : End Using
@@ -759,7 +759,7 @@ Public Class VelratoArchiveCenterStore
         ' first attachment to a record.
         If reference.Storage = SilaArchiveStorageKind.General OrElse reference.FileID > 0 Then AuthorizeScope(c, tx, reference, "Add") : Return
         Dim user = Principal(c, tx), catalog = Columns(c, tx)
-        For Each definition In VelratoArchiveSourceRegistry.Definitions()
+        For Each definition In SilaArchiveSourceRegistry.Definitions()
             ' An ambiguous source is considered only when the caller names it.
             If definition.Custom OrElse (definition.Ambiguous AndAlso definition.Key <> reference.SourceKey) OrElse Not user.Permission(definition.Permission) OrElse (definition.Financial AndAlso Not user.Flag("ShowSarPay")) OrElse Not Has(catalog, definition.Table, definition.IDColumn, "Del") Then Continue For
             Dim join = "", filter = ""

@@ -48,7 +48,7 @@ Public Module VelratoBackupFolderService
                                         Optional connectionString As String = Nothing) As Boolean
         Try
             If String.IsNullOrWhiteSpace(connectionString) Then
-                connectionString = VelratoDatabaseBackupService.ConnectionFor(
+                connectionString = SilaDatabaseBackupService.ConnectionFor(
                     CStr(ServerName),
                     CStr(AccessPort),
                     CStr(DataBaseName),
@@ -57,8 +57,8 @@ Public Module VelratoBackupFolderService
                     My.Settings.name_sa <> "")
             End If
 
-            Dim location As VelratoDatabaseBackupLocation = VelratoDatabaseBackupService.ReadLocation(connectionString)
-            backupFolderPath = VelratoDatabaseBackupService.ResolveBackupFolder(
+            Dim location As SilaDatabaseBackupLocation = SilaDatabaseBackupService.ReadLocation(connectionString)
+            backupFolderPath = SilaDatabaseBackupService.ResolveBackupFolder(
                 location,
                 Application.StartupPath,
                 System.Convert.ToString(SharingPath))
@@ -105,7 +105,7 @@ Public Module VelratoBackupFolderService
             safeDatabaseName = safeDatabaseName.Replace(invalidChar, "_"c)
         Next
 
-        backupFileName = VelratoDatabaseBackupService.CombineServerPath(
+        backupFileName = SilaDatabaseBackupService.CombineServerPath(
             backupPath,
             safeDatabaseName & Format(Now, "yyyy-MM-dd_HH.mm.ss.fff") & "_" & Guid.NewGuid().ToString("N") & ".bak")
         Return True
@@ -157,14 +157,14 @@ Public Module VelratoBackupFolderService
             errorText = ""
 
             Dim password = CStr(If(passwordOverride Is Nothing, UserPassword, passwordOverride))
-            Dim connectionString As String = VelratoDatabaseBackupService.ConnectionFor(CStr(ServerName), CStr(AccessPort), CStr(DataBaseName), CStr(UserID), password, My.Settings.name_sa <> "")
+            Dim connectionString As String = SilaDatabaseBackupService.ConnectionFor(CStr(ServerName), CStr(AccessPort), CStr(DataBaseName), CStr(UserID), password, My.Settings.name_sa <> "")
 
             If Not BuildDatabaseBackupPath(filePrefixAfterDatabaseName, backupFileName, showMessages, connectionString) Then
                 errorText = "لم يتم تجهيز مجلد النسخ الإحتياطي."
                 Return False
             End If
 
-            Dim result As VelratoDatabaseBackupResult = VelratoDatabaseBackupService.BackupTo(connectionString, backupFileName)
+            Dim result As SilaDatabaseBackupResult = SilaDatabaseBackupService.BackupTo(connectionString, backupFileName)
             If Not result.Success Then
                 errorText = result.Message
                 Return False

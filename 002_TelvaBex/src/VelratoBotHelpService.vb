@@ -84,13 +84,13 @@ Public NotInheritable Class VelratoBotHelpService
 
         Try
             Dim pdfResult As SilaPdfExportResult =
-                VelratoPdfResultExporter.Export(
+                SilaPdfResultExporter.Export(
                     VelratoBotUsageGuideCatalog.BuildReport(isAuthenticated, sessionUserName),
                     logContext
                 )
 
             If pdfResult Is Nothing OrElse String.IsNullOrWhiteSpace(pdfResult.DocumentPath) Then
-                VelratoAiRuntimeLogger.WriteRuntimeEvent(
+                SilaAiRuntimeLogger.WriteRuntimeEvent(
                     "HELP_PDF_NOT_GENERATED",
                     "تعذر توليد ملف دليل استخدام بوت سيلا.",
                     Nothing
@@ -107,7 +107,7 @@ Public NotInheritable Class VelratoBotHelpService
             }
 
         Catch ex As Exception
-            VelratoAiRuntimeLogger.WriteRuntimeEvent(
+            SilaAiRuntimeLogger.WriteRuntimeEvent(
                 "HELP_PDF_FAILED",
                 "حدث خطأ أثناء توليد دليل استخدام بوت سيلا.",
                 New Dictionary(Of String, Object) From {

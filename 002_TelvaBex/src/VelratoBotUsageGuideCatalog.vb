@@ -1076,11 +1076,11 @@ Public NotInheritable Class VelratoBotUsageGuideCatalog
     End Function
 
     Private Shared Sub AddGuideColumns(report As SilaGenericTableReport)
-        report.Columns.Add(New VelratoGenericTableColumn() With {.FieldName = "section", .Caption = B("2YLYs9mF"), .Alignment = "right", .Width = 120})
-        report.Columns.Add(New VelratoGenericTableColumn() With {.FieldName = "question", .Caption = B("2KfZhNiz2KTYp9mEINin2YTZhdiq2YjZgti5"), .Alignment = "right", .Width = 170})
-        report.Columns.Add(New VelratoGenericTableColumn() With {.FieldName = "examples", .Caption = B("2KPZhdir2YTYqSDYqtix2LPZhNmH2Kcg2YTZhNio2YjYqg=="), .Alignment = "right", .Width = 250})
-        report.Columns.Add(New VelratoGenericTableColumn() With {.FieldName = "output", .Caption = B("2YXYp9iw2Kcg2YrZgdi52YQg2KfZhNio2YjYqtif"), .Alignment = "right", .Width = 220})
-        report.Columns.Add(New VelratoGenericTableColumn() With {.FieldName = "notes", .Caption = B("2YXZhNin2K3YuNin2Kog2YfYp9mF2Kk="), .Alignment = "right", .Width = 220})
+        report.Columns.Add(New SilaGenericTableColumn() With {.FieldName = "section", .Caption = B("2YLYs9mF"), .Alignment = "right", .Width = 120})
+        report.Columns.Add(New SilaGenericTableColumn() With {.FieldName = "question", .Caption = B("2KfZhNiz2KTYp9mEINin2YTZhdiq2YjZgti5"), .Alignment = "right", .Width = 170})
+        report.Columns.Add(New SilaGenericTableColumn() With {.FieldName = "examples", .Caption = B("2KPZhdir2YTYqSDYqtix2LPZhNmH2Kcg2YTZhNio2YjYqg=="), .Alignment = "right", .Width = 250})
+        report.Columns.Add(New SilaGenericTableColumn() With {.FieldName = "output", .Caption = B("2YXYp9iw2Kcg2YrZgdi52YQg2KfZhNio2YjYqtif"), .Alignment = "right", .Width = 220})
+        report.Columns.Add(New SilaGenericTableColumn() With {.FieldName = "notes", .Caption = B("2YXZhNin2K3YuNin2Kog2YfYp9mF2Kk="), .Alignment = "right", .Width = 220})
     End Sub
 
     Private Shared Sub AddGuideRow(report As SilaGenericTableReport, item As VelratoBotUsageGuideItem)

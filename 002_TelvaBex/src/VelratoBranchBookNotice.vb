@@ -28,7 +28,7 @@ Public NotInheritable Class VelratoBranchBookNotice
     ''' Exact notice text for an other-branch sheet; empty branch label falls back to "آخر".
     ''' </summary>
     Public Shared Function NoticeText(sheetBranchId As Long) As String
-        Dim branchName As String = VelratoDimensionUi.BranchName(sheetBranchId)
+        Dim branchName As String = SilaDimensionUi.BranchName(sheetBranchId)
         If String.IsNullOrWhiteSpace(branchName) Then
             ' An unresolved branch name still yields readable text instead of empty
             ' guillemets.

@@ -86,7 +86,7 @@ Public NotInheritable Class VelratoBranchInfoProvider
 
     Private Shared Sub ApplyBranchCore(info As DataTable, branchId As Object,
                                       readTable As Func(Of String, DataTable))
-        Dim bid As Long = VelratoDimensionTags.ToId(branchId)
+        Dim bid As Long = SilaDimensionTags.ToId(branchId)
         ' Zero or negative ids mean no branch; the company header is returned unchanged.
         If bid <= 0 OrElse info Is Nothing OrElse info.Rows.Count = 0 Then Return
         Dim bt As DataTable

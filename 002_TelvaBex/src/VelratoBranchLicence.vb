@@ -156,16 +156,16 @@ Public NotInheritable Class VelratoBranchLicence
             If confirmedUtc.Year < 2000 OrElse confirmedUtc.Year >= 9000 Then Return False
 
             Dim untilText As String = String.Empty
-            If licenceUntilUtc.HasValue Then untilText = VelratoOfflineLogin.FormatUtc(Truncate(Silence(licenceUntilUtc.Value)))
+            If licenceUntilUtc.HasValue Then untilText = SilaOfflineLogin.FormatUtc(Truncate(Silence(licenceUntilUtc.Value)))
 
             Dim grant As New JObject()
             grant("v") = New JValue(1L)
             grant("state") = New JValue("granted")
             grant("registry_scope") = New JValue(If(registryScope, String.Empty))
             ' Only cloud grants carry an authority time, defaulting to the confirmation time.
-            If route = "cloud" Then grant("authority_utc") = New JValue(VelratoOfflineLogin.FormatUtc(Truncate(Silence(cloudAuthorityUtc.GetValueOrDefault(confirmedUtc)))))
+            If route = "cloud" Then grant("authority_utc") = New JValue(SilaOfflineLogin.FormatUtc(Truncate(Silence(cloudAuthorityUtc.GetValueOrDefault(confirmedUtc)))))
             grant("route") = New JValue(route)
-            grant("confirmed_utc") = New JValue(VelratoOfflineLogin.FormatUtc(confirmedUtc))
+            grant("confirmed_utc") = New JValue(SilaOfflineLogin.FormatUtc(confirmedUtc))
             grant("source") = New JValue(timeSource)
             ' until_utc is always written. An empty string means no end date, while a missing
             ' key makes TryRead reject the grant.
@@ -194,7 +194,7 @@ Public NotInheritable Class VelratoBranchLicence
         Dim json As New JObject()
         json("v") = New JValue(1L)
         json("company_key") = New JValue(seenCompanyKey)
-        json("seen_utc") = New JValue(VelratoOfflineLogin.FormatUtc(utc))
+        json("seen_utc") = New JValue(SilaOfflineLogin.FormatUtc(utc))
         WriteProtectedFile(Path.Combine(FolderFor(rootFolder, database), SeenFileName),
                            System.Text.Encoding.UTF8.GetBytes(VelratoOfflineCanonicalJson.Write(json)))
     End Sub
@@ -209,7 +209,7 @@ Public NotInheritable Class VelratoBranchLicence
             If json.Value(Of Long)("v") <> 1 OrElse Not String.Equals(json.Value(Of String)("company_key"), grantCompanyKey, StringComparison.Ordinal) Then
                 Return DateTime.MinValue
             End If
-            Return VelratoOfflineLogin.ParseUtc(If(json.Value(Of String)("seen_utc"), String.Empty))
+            Return SilaOfflineLogin.ParseUtc(If(json.Value(Of String)("seen_utc"), String.Empty))
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             Return DateTime.MinValue
         End Try
@@ -233,12 +233,12 @@ Public NotInheritable Class VelratoBranchLicence
 
             Dim grant As New SilaBranchLicenceGrant With {
                 .Route = If(document.Value(Of String)("route"), String.Empty),
-                .ConfirmedUtc = VelratoOfflineLogin.ParseUtc(If(document.Value(Of String)("confirmed_utc"), String.Empty)),
+                .ConfirmedUtc = SilaOfflineLogin.ParseUtc(If(document.Value(Of String)("confirmed_utc"), String.Empty)),
                 .TimeSource = If(document.Value(Of String)("source"), String.Empty),
                 .BusinessId = businessId,
                 .Database = (If(document.Value(Of String)("database"), String.Empty)).Trim(),
                 .RegistryScope = If(document.Value(Of String)("registry_scope"), String.Empty),
-                .CloudAuthorityUtc = VelratoOfflineLogin.ParseUtc(If(document.Value(Of String)("authority_utc"), String.Empty)),
+                .CloudAuthorityUtc = SilaOfflineLogin.ParseUtc(If(document.Value(Of String)("authority_utc"), String.Empty)),
                 .Product = (If(document.Value(Of String)("product"), String.Empty)).Trim(),
                 .Machine = If(document.Value(Of String)("machine"), String.Empty),
                 .CompanyKey = If(document.Value(Of String)("company_key"), String.Empty),
@@ -249,7 +249,7 @@ Public NotInheritable Class VelratoBranchLicence
             Dim untilText = document.Value(Of String)("until_utc")
             If untilText Is Nothing Then Return Nothing
             If untilText.Length > 0 Then
-                Dim untilUtc = VelratoOfflineLogin.ParseUtc(untilText)
+                Dim untilUtc = SilaOfflineLogin.ParseUtc(untilText)
                 ' Non-empty text that does not parse rejects the grant instead of dropping the
                 ' end date.
                 If untilUtc = DateTime.MinValue Then Return Nothing
@@ -294,33 +294,33 @@ Public NotInheritable Class VelratoBranchLicence
                                     Optional expectedBusiness As Guid? = Nothing,
                                     Optional registryScope As String = Nothing) As SilaOfflineLicenceDecision
         Dim grant = TryRead(rootFolder, database)
-        If grant Is Nothing Then Return VelratoOfflineLicence.Refuse(SilaOfflineLicenceOutcome.NotVerifiable, "grant-missing", Nothing)
-        If expectedRoute IsNot Nothing AndAlso Not String.Equals(expectedRoute, grant.Route, StringComparison.Ordinal) Then Return VelratoOfflineLicence.Refuse(SilaOfflineLicenceOutcome.NotVerifiable, "grant-route", Nothing)
-        If expectedProduct IsNot Nothing AndAlso Not String.Equals(expectedProduct, grant.Product, StringComparison.OrdinalIgnoreCase) Then Return VelratoOfflineLicence.Refuse(SilaOfflineLicenceOutcome.NotVerifiable, "grant-product", Nothing)
-        If expectedBusiness.HasValue AndAlso expectedBusiness.Value <> grant.BusinessId Then Return VelratoOfflineLicence.Refuse(SilaOfflineLicenceOutcome.NotVerifiable, "grant-business", Nothing)
+        If grant Is Nothing Then Return SilaOfflineLicence.Refuse(SilaOfflineLicenceOutcome.NotVerifiable, "grant-missing", Nothing)
+        If expectedRoute IsNot Nothing AndAlso Not String.Equals(expectedRoute, grant.Route, StringComparison.Ordinal) Then Return SilaOfflineLicence.Refuse(SilaOfflineLicenceOutcome.NotVerifiable, "grant-route", Nothing)
+        If expectedProduct IsNot Nothing AndAlso Not String.Equals(expectedProduct, grant.Product, StringComparison.OrdinalIgnoreCase) Then Return SilaOfflineLicence.Refuse(SilaOfflineLicenceOutcome.NotVerifiable, "grant-product", Nothing)
+        If expectedBusiness.HasValue AndAlso expectedBusiness.Value <> grant.BusinessId Then Return SilaOfflineLicence.Refuse(SilaOfflineLicenceOutcome.NotVerifiable, "grant-business", Nothing)
         ' A grant with no registry scope matches any caller scope.
-        If registryScope IsNot Nothing AndAlso grant.RegistryScope.Length > 0 AndAlso Not String.Equals(registryScope, grant.RegistryScope, StringComparison.Ordinal) Then Return VelratoOfflineLicence.Refuse(SilaOfflineLicenceOutcome.NotVerifiable, "grant-company", Nothing)
+        If registryScope IsNot Nothing AndAlso grant.RegistryScope.Length > 0 AndAlso Not String.Equals(registryScope, grant.RegistryScope, StringComparison.Ordinal) Then Return SilaOfflineLicence.Refuse(SilaOfflineLicenceOutcome.NotVerifiable, "grant-company", Nothing)
         If grant.Route = "cloud" Then
             Try
                 Dim denied = ReadCloudDenial(rootFolder, database, grant.BusinessId)
                 ' A cloud grant is refused while its authority time is not newer than the
                 ' recorded denial. A denial file that exists but cannot be read is treated as
                 ' a refusal, not as "no denial".
-                If denied.HasValue AndAlso grant.CloudAuthorityUtc <= denied.Value Then Return VelratoOfflineLicence.Refuse(SilaOfflineLicenceOutcome.NotVerifiable, "grant-cloud-denied", Nothing)
+                If denied.HasValue AndAlso grant.CloudAuthorityUtc <= denied.Value Then Return SilaOfflineLicence.Refuse(SilaOfflineLicenceOutcome.NotVerifiable, "grant-cloud-denied", Nothing)
             Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
-                Return VelratoOfflineLicence.Refuse(SilaOfflineLicenceOutcome.NotVerifiable, "grant-cloud-denial-unreadable", Nothing)
+                Return SilaOfflineLicence.Refuse(SilaOfflineLicenceOutcome.NotVerifiable, "grant-cloud-denial-unreadable", Nothing)
             End Try
         End If
 
         Dim card As New SilaOfflineCompanyCard With {
             .CompanyKey = CompanyKey(grant.Database, grant.BusinessId)
         }
-        card.Licence = New VelratoOfflineLicenceFacts With {
+        card.Licence = New SilaOfflineLicenceFacts With {
             .Route = grant.Route,
             .BusinessId = grant.BusinessId,
             .Product = grant.Product
         }
-        card.LicenceGrant = New VelratoOfflineLicenceGrant With {
+        card.LicenceGrant = New SilaOfflineLicenceGrant With {
             .Route = grant.Route,
             .ConfirmedUtc = grant.ConfirmedUtc,
             .TimeSource = grant.TimeSource,
@@ -334,13 +334,13 @@ Public NotInheritable Class VelratoBranchLicence
             .EntrySeq = 0L,
             .SeenUtc = grant.SeenUtc
         }
-        Dim licenceEnvironment As New VelratoOfflineLicenceEnvironment With {
+        Dim licenceEnvironment As New SilaOfflineLicenceEnvironment With {
             .VelratoProductName = grant.Product,
             .MachineHash = machineHash,
             .UtcNow = Function() utcNow,
             .SavedStatePrecedesCloneMark = cloneRule
         }
-        Return VelratoOfflineLicence.Evaluate(card, licenceEnvironment)
+        Return SilaOfflineLicence.Evaluate(card, licenceEnvironment)
     End Function
 
 #End Region
@@ -386,7 +386,7 @@ Public NotInheritable Class VelratoBranchLicence
 
     Private Shared Function ReadCloudDenial(root As String, database As String, business As Guid) As DateTime?
         Try
-            Dim value = VelratoOfflineLogin.ParseUtc(StrictUtf8.GetString(ReadProtectedFile(CloudDenialPath(root, database, business))))
+            Dim value = SilaOfflineLogin.ParseUtc(StrictUtf8.GetString(ReadProtectedFile(CloudDenialPath(root, database, business))))
             ' A file that decodes but holds no valid time throws here, so Evaluate refuses.
             ' Only a missing file or folder means there is no denial.
             If value = DateTime.MinValue Then Throw New InvalidDataException("Invalid cloud decision.")
@@ -427,7 +427,7 @@ Public NotInheritable Class VelratoBranchLicence
             ' stored time in place, so a late or replayed refusal cannot reopen a grant that
             ' was already denied.
             If existing.HasValue AndAlso existing.Value >= value Then Return
-            WriteProtectedFile(denialPath, System.Text.Encoding.UTF8.GetBytes(VelratoOfflineLogin.FormatUtc(value)))
+            WriteProtectedFile(denialPath, System.Text.Encoding.UTF8.GetBytes(SilaOfflineLogin.FormatUtc(value)))
         End Using
     End Sub
 

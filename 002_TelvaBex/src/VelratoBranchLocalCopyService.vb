@@ -25,10 +25,10 @@ Public NotInheritable Class VelratoBranchLocalCopyService
     Private Shared _demandSinceUtc As DateTime?
     Private Shared _demandRetry As Boolean
 
-    Public Shared OutboxStarter As Action(Of String) = AddressOf VelratoBranchOutboxHost.StartIfServerPc
+    Public Shared OutboxStarter As Action(Of String) = AddressOf SilaBranchOutboxHost.StartIfServerPc
 
     ''' <summary>تحرير جلسات الوصل قبل تحديث النسخة المحلية لتفادي بقاء القاعدة مشغولة.</summary>
-    Public Shared PoolReleaser As Action(Of String) = AddressOf VelratoBranchOutboxHost.ReleaseSessions
+    Public Shared PoolReleaser As Action(Of String) = AddressOf SilaBranchOutboxHost.ReleaseSessions
 
     ''' <summary>جدولة المؤقت. اختبار الخدمة تُعطّلها كي لا تجري دورات فور الإنشاء.</summary>
     Public Shared TimerEnabled As Boolean = True
@@ -63,7 +63,7 @@ Public NotInheritable Class VelratoBranchLocalCopyService
             If String.IsNullOrWhiteSpace(onlineCompanyCs) AndAlso VelratoBranchRemoteCopy.CloudDeviceLoader.Invoke(companyDatabase) Is Nothing AndAlso Not ServedByMailbox(companyDatabase) Then Return
             ' Every pass needs the local profile, so there is no point starting without one.
             If ProfileLoader.Invoke(companyDatabase) Is Nothing Then Return
-            VelratoBranchServerHooks.EnsureComposed(False)
+            SilaBranchServerHooks.EnsureComposed(False)
             SyncLock Gate
                 _database = companyDatabase.Trim()
                 _companyCs = onlineCompanyCs
@@ -91,7 +91,7 @@ Public NotInheritable Class VelratoBranchLocalCopyService
     Private Shared Function ServedByMailbox(companyDatabase As String) As Boolean
         Try
             Dim profile = ProfileLoader.Invoke(companyDatabase)
-            Return profile IsNot Nothing AndAlso VelratoBranchMailboxSettings.Enabled(profile.ConnectionString(15))
+            Return profile IsNot Nothing AndAlso SilaBranchMailboxSettings.Enabled(profile.ConnectionString(15))
         Catch ex As Exception
             Return False
         End Try
@@ -117,7 +117,7 @@ Public NotInheritable Class VelratoBranchLocalCopyService
         Interlocked.Exchange(_demand, 0)
         _demandSinceUtc = Nothing
         _demandRetry = False
-        VelratoBranchOutboxHost.Stop()
+        SilaBranchOutboxHost.Stop()
     End Sub
 
     ''' <summary>
@@ -272,8 +272,8 @@ Public NotInheritable Class VelratoBranchLocalCopyService
             ' here.
             Dim companyUnreachable = direct IsNot Nothing AndAlso String.Equals(direct.Status, "failed", StringComparison.Ordinal) AndAlso String.Equals(direct.Line, "تعذر الوصول إلى الشركة الآن؛ يُعاد التحديث تلقائيًا حين يعود الاتصال.", StringComparison.Ordinal)
             If Not serverPassThrough AndAlso Not companyUnreachable Then Return direct
-            If Not VelratoBranchMailboxSettings.Enabled(localCs) Then Return direct
-            Dim mailbox = VelratoBranchMailboxTransport.Run(profile, localCs, True, New LogProgress, token)
+            If Not SilaBranchMailboxSettings.Enabled(localCs) Then Return direct
+            Dim mailbox = SilaBranchMailboxTransport.Run(profile, localCs, True, New LogProgress, token)
             If mailbox Is Nothing Then Return direct
             Select Case mailbox.Status
                 ' These statuses mean the mailbox could not act, so the direct result is kept
@@ -310,13 +310,13 @@ Public NotInheritable Class VelratoBranchLocalCopyService
     ''' </summary>
     Private Shared Function OutboxSettled(localCs As String, localDatabase As String) As Boolean
         Try
-            Using master = New SqlConnection(VelratoBranchSeedService.MasterConnection(localCs))
+            Using master = New SqlConnection(SilaBranchSeedService.MasterConnection(localCs))
                 master.Open()
                 ' When the lookup returns Nothing, the local database does not exist yet, so a
                 ' refresh has nothing to overwrite.
-                If VelratoBranchSeedService.Scalar(master, "SELECT DB_ID(@d)", "@d", localDatabase) Is Nothing Then Return True
+                If SilaBranchSeedService.Scalar(master, "SELECT DB_ID(@d)", "@d", localDatabase) Is Nothing Then Return True
             End Using
-            Dim safety = VelratoBranchSeedService.ReadRefreshSafety(localCs)
+            Dim safety = SilaBranchSeedService.ReadRefreshSafety(localCs)
             ' A missing safety record counts as unsettled and holds the refresh back.
             Return safety IsNot Nothing AndAlso safety.Safe
         Catch ex As SqlClient.SqlException
@@ -396,7 +396,7 @@ Public NotInheritable Class VelratoBranchLocalCopyService
             Dim profile = ProfileLoader.Invoke(companyDatabase)
             If profile Is Nothing Then Return "none"
             VelratoBranchLicence.MigrateLegacy(companyDatabase)
-            Return VelratoBranchMachineStore.EnsureMigrated(VelratoBranchOutboxHost.StoreKeyFor(profile.ConnectionString(15)))
+            Return VelratoBranchMachineStore.EnsureMigrated(SilaBranchOutboxHost.StoreKeyFor(profile.ConnectionString(15)))
         Catch ex As Exception
             Return "failed"
         End Try
@@ -442,7 +442,7 @@ Public NotInheritable Class VelratoBranchLocalCopyService
                 End If
                 Return result
             End If
-            VelratoBranchServerHooks.EnsureComposed(False)
+            SilaBranchServerHooks.EnsureComposed(False)
             ' A cloud device gets an empty company connection string; otherwise the saved
             ' company link supplies it.
             Return VelratoBranchRemoteCopy.PullAndRefresh(If(cloudDevice IsNot Nothing, String.Empty, VelratoBranchOutboxUpload.CompanyConnectionString(companyLink)), profile, progress, token)

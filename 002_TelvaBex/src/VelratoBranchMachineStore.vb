@@ -141,7 +141,7 @@ Public NotInheritable Class VelratoBranchMachineStore
     ''' هل لهذا المخزن هوية جهاز موجودة على القرص؟
     ''' </summary>
     Public Shared Function HasProvisionedStore(storeKey As String) As Boolean
-        If String.IsNullOrEmpty(storeKey) OrElse String.IsNullOrEmpty(VelratoOfflineDesk.MachineHash()) Then Return False
+        If String.IsNullOrEmpty(storeKey) OrElse String.IsNullOrEmpty(SilaOfflineDesk.MachineHash()) Then Return False
         Try
             If EnsureMigrated(storeKey) = "failed" Then Return False
             ' Only the machine layout is checked, so a store left in the legacy layout after a
@@ -169,7 +169,7 @@ Public NotInheritable Class VelratoBranchMachineStore
             reason = "no-company"
             Return Nothing
         End If
-        Dim machine = VelratoOfflineDesk.MachineHash()
+        Dim machine = SilaOfflineDesk.MachineHash()
         If String.IsNullOrEmpty(machine) Then
             reason = "machine"
             Return Nothing
@@ -249,7 +249,7 @@ Public NotInheritable Class VelratoBranchMachineStore
             ' If copies to the second disk are still queued or have failures nobody took, all
             ' full-check stamps are removed. The next start then runs a full pass instead of the
             ' fast path.
-            If VelratoOfflineSecondCopy.Pending OrElse VelratoOfflineSecondCopy.UnreportedFailures > 0 Then
+            If SilaOfflineSecondCopy.Pending OrElse SilaOfflineSecondCopy.UnreportedFailures > 0 Then
                 For Each p In Directory.GetFiles(NoteFolder(), "outbox-fullcheck-*.txt")
                     File.Delete(p)
                 Next
@@ -475,7 +475,7 @@ Public NotInheritable Class VelratoBranchMachineStore
     End Function
 
     Private Shared Sub CopyInto(source As String, target As String)
-        VelratoOfflineSecondCopy.CopyNow(source, target)
+        SilaOfflineSecondCopy.CopyNow(source, target)
     End Sub
 
     ''' <summary>
@@ -494,7 +494,7 @@ Public NotInheritable Class VelratoBranchMachineStore
                 If i = 0 Then
                     CopyInto(filePath, target)
                 Else
-                    VelratoOfflineSecondCopy.Enqueue(filePath, target)
+                    SilaOfflineSecondCopy.Enqueue(filePath, target)
                 End If
             Next
         Catch ex As Exception When TypeOf ex Is IOException OrElse
@@ -603,7 +603,7 @@ Public NotInheritable Class VelratoBranchMachineStore
             ' the last full pass is under FullCheckHours old and the newest five documents match.
             ' While the breaker is open only the local mirror is compared.
             If armed AndAlso targets.Count = mirrors.Count AndAlso FullCheckFresh(storeKey) AndAlso
-               TailOk(main, If(VelratoOfflineSecondCopy.BreakerOpen, mirrors.Take(1).ToList(), mirrors)) Then
+               TailOk(main, If(SilaOfflineSecondCopy.BreakerOpen, mirrors.Take(1).ToList(), mirrors)) Then
                 SyncLock MirrorGate
                     MirrorDone.Add(doneKey)
                     CleanKeys.Add(storeKey)
@@ -612,7 +612,7 @@ Public NotInheritable Class VelratoBranchMachineStore
             End If
 
             ' While the breaker is open, only the local mirror may serve as a source.
-            If VelratoOfflineSecondCopy.BreakerOpen Then targets.RemoveAll(Function(m) Not String.Equals(m, mirrors(0), StringComparison.OrdinalIgnoreCase))
+            If SilaOfflineSecondCopy.BreakerOpen Then targets.RemoveAll(Function(m) Not String.Equals(m, mirrors(0), StringComparison.OrdinalIgnoreCase))
             ' The newest seq.dat goes first, so the freshest mirror fills gaps first. Later
             ' mirrors only supply what is still missing, because HealFromMirror records each copy
             ' in mainIndex.
@@ -671,7 +671,7 @@ Public NotInheritable Class VelratoBranchMachineStore
             Next
             ' Failures of queued copies to the second disk also count against this pass. Taking
             ' them consumes the count.
-            If VelratoOfflineSecondCopy.TakeAsyncFailures() > 0 Then
+            If SilaOfflineSecondCopy.TakeAsyncFailures() > 0 Then
                 mirrorsClean = False
             End If
             SyncLock MirrorGate
@@ -990,7 +990,7 @@ Public NotInheritable Class VelratoBranchMachineStore
     Private Shared Function CatchUpMirror(ma As Dictionary(Of String, FileInfo), mirror As String, isLocal As Boolean) As Boolean
         If ma Is Nothing Then Return True
         ' While the breaker is open the second disk is not touched and counts as not clean.
-        If Not isLocal AndAlso VelratoOfflineSecondCopy.BreakerOpen Then Return False
+        If Not isLocal AndAlso SilaOfflineSecondCopy.BreakerOpen Then Return False
         Dim mi = IndexLimited(mirror, isLocal)
         ' The remote index took longer than 5 seconds.
         If mi Is Nothing Then Return False
@@ -1011,7 +1011,7 @@ Public NotInheritable Class VelratoBranchMachineStore
                     ' The local mirror is written at once; the second disk goes through the queue.
                     If isLocal Then
                         CopyInto(pair.Value.FullName, Path.Combine(mirror, pair.Key))
-                    ElseIf Not VelratoOfflineSecondCopy.Enqueue(pair.Value.FullName, Path.Combine(mirror, pair.Key)) Then
+                    ElseIf Not SilaOfflineSecondCopy.Enqueue(pair.Value.FullName, Path.Combine(mirror, pair.Key)) Then
                         clean = False
                         ' The queue refused the copy, so the rest is left for a later pass.
                         Exit For
@@ -1048,7 +1048,7 @@ Public NotInheritable Class VelratoBranchMachineStore
                              CultureInfo.InvariantCulture, documents)
             File.Delete(notePath)
             Return If(documents > 0,
-                      "استُرجع من النسخة الثانية: " & VelratoBranchReconcile.DocumentsPhrase(documents),
+                      "استُرجع من النسخة الثانية: " & SilaBranchReconcile.DocumentsPhrase(documents),
                       "استُرجعت مستندات من النسخة الثانية")
         Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is UnauthorizedAccessException OrElse
                                    TypeOf ex Is IndexOutOfRangeException
@@ -1097,7 +1097,7 @@ Public NotInheritable Class VelratoBranchMachineStore
     Public Shared Sub NoteMirrorHealth(storeKey As String, failures As Integer)
         Dim previous = ReadNoteFile(HealthPath(storeKey))
         ' Taking the queued failures consumes them.
-        Dim completeFailures = failures + VelratoOfflineSecondCopy.TakeAsyncFailures()
+        Dim completeFailures = failures + SilaOfflineSecondCopy.TakeAsyncFailures()
         If completeFailures > 0 Then
             WriteNoteFile(HealthPath(storeKey), MirrorFailingText)
             ForgetFullCheck(storeKey)

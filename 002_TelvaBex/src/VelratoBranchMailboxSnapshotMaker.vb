@@ -145,7 +145,7 @@ Public NotInheritable Class VelratoBranchMailboxSnapshotMaker
     Private Shared Function EngineBackupFolder(m As SqlClient.SqlConnection) As String
         Dim folder As String = String.Empty
         Try
-            Dim rows As DataTable = VelratoBranchSeedService.Table(m,
+            Dim rows As DataTable = SilaBranchSeedService.Table(m,
                 "DECLARE @d nvarchar(4000); " &
                 "EXEC master.dbo.xp_instance_regread N'HKEY_LOCAL_MACHINE'," &
                 "N'Software\Microsoft\MSSQLServer\MSSQLServer',N'BackupDirectory',@d OUTPUT; " &
@@ -155,8 +155,8 @@ Public NotInheritable Class VelratoBranchMailboxSnapshotMaker
             End If
         Catch ex As SqlClient.SqlException
         End Try
-        If String.IsNullOrWhiteSpace(folder) Then folder = VelratoBranchSeedService.DefaultPath(m, "InstanceDefaultBackupPath")
-        If String.IsNullOrWhiteSpace(folder) Then folder = VelratoBranchSeedService.DefaultPath(m, "InstanceDefaultDataPath")
+        If String.IsNullOrWhiteSpace(folder) Then folder = SilaBranchSeedService.DefaultPath(m, "InstanceDefaultBackupPath")
+        If String.IsNullOrWhiteSpace(folder) Then folder = SilaBranchSeedService.DefaultPath(m, "InstanceDefaultDataPath")
         If String.IsNullOrWhiteSpace(folder) Then Throw New IOException("no backup folder")
         ' Trailing backslashes are trimmed, e.g. "D:\Backup\" becomes "D:\Backup".
         Return folder.TrimEnd("\"c)
@@ -194,10 +194,10 @@ Public NotInheritable Class VelratoBranchMailboxSnapshotMaker
         End Try
         ' Reached only when the local delete threw, so the delete is retried through the server.
         Try
-            If m IsNot Nothing Then VelratoBranchSeedService.Exec(m, "EXEC master.dbo.xp_delete_file 0,@p;", "@p", plainPath)
+            If m IsNot Nothing Then SilaBranchSeedService.Exec(m, "EXEC master.dbo.xp_delete_file 0,@p;", "@p", plainPath)
         Catch ex As SqlClient.SqlException
             ' A failed server-side delete is only traced, and the plain file can remain.
-            Trace.WriteLine("VELRATO_MAILBOX_SNAPSHOT_PLAIN_STAYS " & VelratoBranchSeedService.SqlNumbers(ex))
+            Trace.WriteLine("VELRATO_MAILBOX_SNAPSHOT_PLAIN_STAYS " & SilaBranchSeedService.SqlNumbers(ex))
         End Try
     End Sub
 

@@ -41,7 +41,7 @@ Public NotInheritable Class VelratoBranchMigration
     Public Shared Registrar As Action(Of String, VelratoBranchLocalCopyEntry) = AddressOf VelratoBranchLocalCopyRegistry.Register
     Public Shared RegistryReader As Func(Of String, Integer, VelratoBranchLocalCopyEntry) = AddressOf VelratoBranchLocalCopyRegistry.ReadForBranch
     Public Shared BookReturner As Action(Of String, Long) = AddressOf ReturnBooks
-    Public Shared SafetyReader As Func(Of String, VelratoBranchRefreshSafety) = AddressOf VelratoBranchSeedService.ReadRefreshSafety
+    Public Shared SafetyReader As Func(Of String, VelratoBranchRefreshSafety) = AddressOf SilaBranchSeedService.ReadRefreshSafety
     Public Shared Sender As Func(Of String, SilaBranchOutboxSendResult) = AddressOf VelratoBranchOutboxUpload.SendNow
     Public Shared CompanyProbe As Func(Of String, Boolean) = AddressOf OpensWith
     Public Shared NetworkNamer As Func(Of String, String) = AddressOf NetworkNameOf
@@ -49,7 +49,7 @@ Public NotInheritable Class VelratoBranchMigration
     Public Shared RegistryNameReader As Func(Of String) = AddressOf ReadRegistryName
     Public Shared CloudBound As Func(Of Boolean) = Function() VelratoCloudRuntime.IsOnline
     Public Shared ServiceMover As Func(Of String, SilaBranchCompanyLinkData, String) = AddressOf MoveServiceToCompany
-    Public Shared ServiceChildReader As Func(Of Boolean) = Function() VelratoHeadlessCompanyHost.IsHeadless
+    Public Shared ServiceChildReader As Func(Of Boolean) = Function() SilaHeadlessCompanyHost.IsHeadless
     Public Shared MainMarkReader As Func(Of Boolean) = Function() My.Settings.IsMainServer
     Public Shared MainMarkClearer As Action = AddressOf ClearMainDeviceMark
     Public Shared BranchOnlyMarkReader As Func(Of Boolean) = AddressOf VelratoServicePaths.BranchOnlyMarked
@@ -93,7 +93,7 @@ Public NotInheritable Class VelratoBranchMigration
         ' waiting, and the flag is cleared in Finally even when the pass throws.
         If Threading.Interlocked.Exchange(_passBusy, 1) <> 0 Then Return
         Try
-            Dim scope As String = VelratoBranchOutboxHost.StoreKeyFor(branchCs)
+            Dim scope As String = SilaBranchOutboxHost.StoreKeyFor(branchCs)
             SyncLock PassGate
                 ' Once a store key has finished, later calls for that key return without work
                 ' until the process ends or ResetForTests runs.
@@ -179,7 +179,7 @@ Public NotInheritable Class VelratoBranchMigration
             moved.Save()
             VelratoServicePaths.WriteLog("service",
                 "BRANCH_SERVICE_MOVED database=" & link.Database.Trim())
-            VelratoHeadlessCompanyHost.RequestRoleChange()
+            SilaHeadlessCompanyHost.RequestRoleChange()
             Return "moved"
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             Trace.WriteLine("Branch service move: " & ex.GetType().Name)
@@ -208,10 +208,10 @@ Public NotInheritable Class VelratoBranchMigration
     Private Shared Sub ClearMainDeviceMark()
         ' The saved setting, the startup entry and the in-memory module flag are all cleared, so
         ' this session and the next start agree.
-        VelratoSettingsStore.UpdateSettings(Sub()
+        SilaSettingsStore.UpdateSettings(Sub()
             My.Settings.IsMainServer = False
         End Sub)
-        VelratoResidentDeviceSettings.SetStartup(False)
+        SilaResidentDeviceSettings.SetStartup(False)
         TelvaBexModule.IsMainServer = False
     End Sub
 
@@ -243,7 +243,7 @@ Public NotInheritable Class VelratoBranchMigration
                 Return Made(result, "done", String.Empty)
             End If
             ' Reset blocking is judged against the later of SeededUtc and SeedBackupFinishedUtc.
-            If VelratoBranchReset.IsBlocked(link.Database,
+            If SilaBranchReset.IsBlocked(link.Database,
                                          If(branch.SeededUtc > branch.SeedBackupFinishedUtc,
                                             branch.SeededUtc, branch.SeedBackupFinishedUtc)) Then
                 Return Made(result, "reset", String.Empty)
@@ -252,7 +252,7 @@ Public NotInheritable Class VelratoBranchMigration
                 Return Made(result, "waiting", WaitingLine)
             End If
 
-            Dim storeKey As String = VelratoBranchOutboxHost.StoreKeyFor(branchCs)
+            Dim storeKey As String = SilaBranchOutboxHost.StoreKeyFor(branchCs)
             Using holder = SilaOfflineMutexHolder.TryAcquire(
                         "VelratoBranchMigration-" & Hash(storeKey), 0, True)
                 If holder Is Nothing Then Return Made(result, "busy", String.Empty)
@@ -261,7 +261,7 @@ Public NotInheritable Class VelratoBranchMigration
                 If ProfileLoader(link.Database) IsNot Nothing Then
                     Return Made(result, "done", String.Empty)
                 End If
-                VelratoBranchServerHooks.EnsureComposed(False)
+                SilaBranchServerHooks.EnsureComposed(False)
 
                 Dim safety As VelratoBranchRefreshSafety = SafetyReader(branchCs)
                 Dim sendCycles As Integer = 0
@@ -320,7 +320,7 @@ Public NotInheritable Class VelratoBranchMigration
                     .LoginSecret = builder.Password,
                     .LastRefreshUtc = refreshedAt,
                     .ProgramVersion = FrmBranchServerSetup.ProgramVersion(),
-                    .MachineKey = VelratoOfflineDesk.MachineHash()
+                    .MachineKey = SilaOfflineDesk.MachineHash()
                 }
                 Try
                     ' Registration comes before the profile save, and the saved profile is what
@@ -449,7 +449,7 @@ Public NotInheritable Class VelratoBranchMigration
         Dim stored As SilaBranchCompanyLinkData = Nothing
         If VelratoBranchOutboxUpload.TryReadLink(
                 VelratoBranchOutboxUpload.StoreFolderFor(branchCs), stored) Then Return stored
-        Dim seedLink = VelratoBranchSeedService.ReadCompanyLink(branchCs)
+        Dim seedLink = SilaBranchSeedService.ReadCompanyLink(branchCs)
         ' An incomplete seed link gives Nothing, which callers treat as nothing to do.
         If seedLink Is Nothing OrElse Not seedLink.IsComplete Then Return Nothing
         Return New SilaBranchCompanyLinkData() With {
@@ -472,7 +472,7 @@ Public NotInheritable Class VelratoBranchMigration
     End Function
 
     Private Shared Sub ReturnBooks(companyCs As String, branchId As Long)
-        Dim loan As New VelratoBranchBookLoan()
+        Dim loan As New SilaBranchBookLoan()
         loan.Return(companyCs, branchId)
     End Sub
 
@@ -504,9 +504,9 @@ Public NotInheritable Class VelratoBranchMigration
 
     Private Shared Function NetworkNameOf(branchCs As String) As String
         Try
-            Using cn As New SqlConnection(VelratoBranchSeedService.MasterConnection(branchCs))
+            Using cn As New SqlConnection(SilaBranchSeedService.MasterConnection(branchCs))
                 cn.Open()
-                Return VelratoBranchSeedService.NetworkEngineName(cn)
+                Return SilaBranchSeedService.NetworkEngineName(cn)
             End Using
         Catch ex As Exception When TypeOf ex Is SqlException OrElse TypeOf ex Is InvalidOperationException
             Dim source As String = (New SqlConnectionStringBuilder(branchCs)).DataSource.Trim()
@@ -536,13 +536,13 @@ Public NotInheritable Class VelratoBranchMigration
             .Password = password,
             .IntegratedSecurity = False
         }).ConnectionString
-        VelratoSettingsStore.UpdateSettings(Sub()
+        SilaSettingsStore.UpdateSettings(Sub()
                                              ' CleanXml is applied to the three separate fields;
                                              ' the built connection string is stored as it is, in
                                              ' both settings.
-                                             My.Settings.server_name = VelratoSettingsStore.CleanXml(engine)
-                                             My.Settings.name_sa = VelratoSettingsStore.CleanXml(login)
-                                             My.Settings.pas_sa = VelratoSettingsStore.CleanXml(password)
+                                             My.Settings.server_name = SilaSettingsStore.CleanXml(engine)
+                                             My.Settings.name_sa = SilaSettingsStore.CleanXml(login)
+                                             My.Settings.pas_sa = SilaSettingsStore.CleanXml(password)
                                              My.Settings.serverCn = cn
                                              My.Settings.CnServer = cn
                                          End Sub)

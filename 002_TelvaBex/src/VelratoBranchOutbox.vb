@@ -44,7 +44,7 @@ Partial Public NotInheritable Class VelratoBranchOutbox
                 CardGone(row)
                 Return
             End If
-            Dim capture As New VelratoOfflineCategoryCapture With {
+            Dim capture As New SilaOfflineCategoryCapture With {
                 .Name = TxtOf(info.Rows(0), "CategoryName")
             }
             Dim parent = VelratoBranchOutboxReader.Lng(info.Rows(0)("ParentCategoryID"))

@@ -412,8 +412,8 @@ Public NotInheritable Class VelratoBranchOutboxReader
                             Return If(Not headerHas(col) OrElse IsDBNull(h(col)), "", Txt(h(col), max))
                         End Function
         ' The price class of the document; only 0..3 travels.
-        If TypeOf model Is VelratoOfflineInvoiceCapture Then
-            Dim invoice = CType(model, VelratoOfflineInvoiceCapture)
+        If TypeOf model Is SilaOfflineInvoiceCapture Then
+            Dim invoice = CType(model, SilaOfflineInvoiceCapture)
             If headerHas("FatoraSarType") AndAlso Lng(h("FatoraSarType")) >= 0 AndAlso
                Lng(h("FatoraSarType")) <= 3 Then invoice.PriceType = CInt(Lng(h("FatoraSarType")))
             invoice.MarkupText = headerTxt("AddSarNisba", 10)
@@ -428,7 +428,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
             invoice.RepAccountId = headerLng("TreeID_Mandob")
             invoice.RepCommission = headerTxt("MandobSarNisba", 2000)
         Else
-            Dim stock = CType(model, VelratoOfflineStockCapture)
+            Dim stock = CType(model, SilaOfflineStockCapture)
             ' A foreign head takes the currency discount; any other head takes the local one.
             Dim foreign = Lng(h("CurrID")) <> _baseCurrency AndAlso Lng(h("CurrID")) > 0
             stock.Discount = D3(If(foreign, Dec(h("CurrFatoraAlkhasm")), Dec(h("FatoraAlkhasm"))))
@@ -466,7 +466,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
         SetBranch(model, "OrderPathId", headerLng("OrderPathID"))
         SetBranch(model, "Classification", ClassificationOf(h))
         ' The asserted totals of the branch, so the receiving side can check what it books.
-        Dim asserted As New VelratoOfflineAssertedTotals With {
+        Dim asserted As New SilaOfflineAssertedTotals With {
             .Total = D3(Dec(h("CurrFatoraTotal"))),
             .Discount = D3(Dec(h("CurrFatoraAlkhasm"))),
             .Net = D3(Dec(h("CurrFatoraAlsafy"))),
@@ -502,7 +502,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
             Next
             For Each leg As KeyValuePair(Of Long, Decimal) In expected
                 If leg.Value <> 0D Then asserted.JournalNet.Add(
-                    New VelratoOfflineAssertedLeg With {.AccountId = leg.Key, .Net = D3(leg.Value)})
+                    New SilaOfflineAssertedLeg With {.AccountId = leg.Key, .Net = D3(leg.Value)})
             Next
         End If
         SetBranch(model, "Asserted", asserted)
@@ -654,8 +654,8 @@ Public NotInheritable Class VelratoBranchOutboxReader
                 ' currency 1.
                 Dim foreign = headerCurrency <> _baseCurrency AndAlso headerCurrency > 0
                 If kindName = "manufacturing.create" Then Return ManufacturingPayload(d, h, lines, ref, device, stamp, localDate, validation)
-                If Array.IndexOf(VelratoOfflinePayloads.StockKinds, kindName) >= 0 Then
-                    Dim stock As New VelratoOfflineStockCapture With {
+                If Array.IndexOf(SilaOfflinePayloads.StockKinds, kindName) >= 0 Then
+                    Dim stock As New SilaOfflineStockCapture With {
                         .Kind = kindName,
                         .SheetId = d.Sheet,
                         .CurrencyId = CInt(Math.Max(1L, headerCurrency)),
@@ -691,10 +691,10 @@ Public NotInheritable Class VelratoBranchOutboxReader
                     Next
                     FillBranchHeader(stock, h, sheet, staticRow, kindName)
                     If Not LegacyReader Then FillDroppedFields(stock, h, sheet, lines, d.Kind)
-                    validation.AddRange(VelratoOfflinePayloads.ValidateStock(stock))
-                    Return VelratoOfflinePayloads.BuildStock(stock)
+                    validation.AddRange(SilaOfflinePayloads.ValidateStock(stock))
+                    Return SilaOfflinePayloads.BuildStock(stock)
                 Else
-                    Dim invoice As New VelratoOfflineInvoiceCapture With {
+                    Dim invoice As New SilaOfflineInvoiceCapture With {
                         .Kind = kindName,
                         .SheetId = d.Sheet,
                         .AccountId = Lng(h("TreeID")),
@@ -766,10 +766,10 @@ Public NotInheritable Class VelratoBranchOutboxReader
                     ' Commission rows travel on a sales invoice only.
                     If d.Kind = 1 Then invoice.RepRows = CommissionRows(d,
                         New HashSet(Of String)(invoice.Lines.Select(Function(x) x.LineId)))
-                    validation.AddRange(VelratoOfflinePayloads.ValidateInvoice(invoice))
+                    validation.AddRange(SilaOfflinePayloads.ValidateInvoice(invoice))
                     ' The marble block goes on first and the slabs second. Each one parses and
                     ' rewrites the payload only when it has something to add.
-                    Return WithSlabs(WithMarble(VelratoOfflinePayloads.BuildInvoice(invoice), d, h), d)
+                    Return WithSlabs(WithMarble(SilaOfflinePayloads.BuildInvoice(invoice), d, h), d)
                 End If
             Case "E"
                 ' A transfer (kind 12) is stamped with its account transaction. A reservation
@@ -806,12 +806,12 @@ Public NotInheritable Class VelratoBranchOutboxReader
                 ResolveAccount(receipt.AccountId, receipt.AccountRef, receipt.PartyRef)
                 If Not LegacyReader Then FillReceiptReplay(receipt, h, d, foreign)
                 receipt.Classification = ClassificationOf(h)
-                Return Me.WithAccountTxn(VelratoOfflinePayloads.BuildReceipt(receipt), d)
+                Return Me.WithAccountTxn(SilaOfflinePayloads.BuildReceipt(receipt), d)
             Case "T"
                 Dim h = Me.Table(
                     "SELECT * FROM TblFinancialTxn WHERE FinancialTxnID=" & S(d.Id) & " AND DocumentType=" & S(d.Sheet)).Rows(0)
                 Dim currency = Lng(h("CurrID"))
-                Dim financial As New VelratoOfflineFinancialCapture With {
+                Dim financial As New SilaOfflineFinancialCapture With {
                     .SheetId = d.Sheet,
                     .HeaderAccountId = Lng(h("HeaderTreeID")),
                     .CurrencyId = CInt(Math.Max(0L, currency)),
@@ -835,7 +835,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
                     Dim credit = If(currency <> _baseCurrency AndAlso currency > 0,
                                     Dec(leg("Currda")), Dec(leg("da")))
                     ' A side that is zero or negative is sent blank.
-                    financial.Lines.Add(New VelratoOfflineFinancialLine With {
+                    financial.Lines.Add(New SilaOfflineFinancialLine With {
                         .LineId = "l" & bookIndex.ToString(Inv),
                         .AccountId = Lng(leg("TreeID")),
                         .Debit = If(debit > 0D, D3(debit), ""),
@@ -843,8 +843,8 @@ Public NotInheritable Class VelratoBranchOutboxReader
                         .Note = Txt(leg("Note"), 300)})
                 Next
                 financial.Classification = ClassificationOf(h)
-                validation.AddRange(VelratoOfflinePayloads.ValidateFinancial(financial))
-                Return VelratoOfflinePayloads.BuildFinancial(financial)
+                validation.AddRange(SilaOfflinePayloads.ValidateFinancial(financial))
+                Return SilaOfflinePayloads.BuildFinancial(financial)
             Case "Q"
                 Dim q = Me.Table("SELECT * FROM TblQaidNo WHERE DocumentID=" & S(d.Id) & " AND DocumentType=" & S(d.Sheet)).Rows(0)
                 Dim lines = Me.Table(
@@ -866,7 +866,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
                     lines.Rows.Cast(Of DataRow)().Where(Function(x) Lng(x("CurrID")) = journalCurrency) _
                         .Select(Function(x) Dec(x("CurrSarf"))).DefaultIfEmpty(0D).First(),
                     0D)
-                Dim journal As New VelratoOfflineJournalCapture With {
+                Dim journal As New SilaOfflineJournalCapture With {
                     .SheetId = d.Sheet,
                     .CurrencyId = CInt(journalCurrency),
                     .Rate = RateOf(journalCurrency, journalRate),
@@ -906,8 +906,8 @@ Public NotInheritable Class VelratoBranchOutboxReader
                     If q.Table.Columns.Contains("BranchID") Then journal.BranchId = Lng(q("BranchID"))
                 End If
                 journal.Classification = ClassificationOf(q)
-                validation.AddRange(VelratoOfflinePayloads.ValidateJournal(journal))
-                Return Me.WithAccountTxn(VelratoOfflinePayloads.BuildJournal(journal), d)
+                validation.AddRange(SilaOfflinePayloads.ValidateJournal(journal))
+                Return Me.WithAccountTxn(SilaOfflinePayloads.BuildJournal(journal), d)
             Case "J"
                 Return Me.MemoPayload(d, ref, device, stamp, localDate)
             Case Else
@@ -920,8 +920,8 @@ Public NotInheritable Class VelratoBranchOutboxReader
     Private Sub FillDroppedFields(model As Object, h As DataRow, sheet As DataRow, lines As DataTable,
                                   kind As Integer)
         Dim headerHas = Function(col As String) h.Table.Columns.Contains(col)
-        Dim invoice = TryCast(model, VelratoOfflineInvoiceCapture)
-        Dim stock = TryCast(model, VelratoOfflineStockCapture)
+        Dim invoice = TryCast(model, SilaOfflineInvoiceCapture)
+        Dim stock = TryCast(model, SilaOfflineStockCapture)
         ' Callers pass either an invoice or a stock capture. Captured lines are matched by LineId,
         ' and a later duplicate id replaces the earlier one.
         Dim captured = If(invoice IsNot Nothing, invoice.Lines, stock.Lines)
@@ -942,7 +942,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
                 giftLine.ExtrasText = If(gift.Length > 4000, gift.Substring(0, 4000), gift)
             Next
         End If
-        Dim links As New VelratoOfflineLinks()
+        Dim links As New SilaOfflineLinks()
         Dim anyLink = False
         If headerHas("FatoraGarmetraPayShraID") AndAlso headerHas("FatoraGarmetraDocumentType") AndAlso
            Lng(h("FatoraGarmetraPayShraID")) > 0 AndAlso Lng(h("FatoraGarmetraDocumentType")) > 0 Then
@@ -984,7 +984,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
                Lng(sheet("Fatora_Hotel")) = 1 AndAlso headerHas("RoomID") AndAlso headerHas("CheckInDate") AndAlso
                headerHas("CheckOutDate") AndAlso Lng(h("RoomID")) > 0 AndAlso
                Not IsDBNull(h("CheckInDate")) AndAlso Not IsDBNull(h("CheckOutDate")) Then
-                Dim stay As New VelratoOfflineHotelStay With {
+                Dim stay As New SilaOfflineHotelStay With {
                     .RoomId = Lng(h("RoomID")),
                     .CheckIn = CDate(h("CheckInDate")).ToString("yyyy-MM-dd", Inv),
                     .CheckOut = CDate(h("CheckOutDate")).ToString("yyyy-MM-dd", Inv)}
@@ -1018,11 +1018,11 @@ Public NotInheritable Class VelratoBranchOutboxReader
                         "FROM TblFatoraExpense WHERE FatoraID=" & S(Lng(h("FatoraID"))) & " AND DocumentType=" &
                         S(Lng(h("DocumentType"))) & " ORDER BY SortOrder,ExpenseID")
                     If expenseRows.Rows.Count > 0 Then
-                        invoice.Expenses = New List(Of VelratoOfflineExpenseRow)()
+                        invoice.Expenses = New List(Of SilaOfflineExpenseRow)()
                         For Each e As DataRow In expenseRows.Rows
                             ' The exchange rate keeps its four decimals.
                             Dim rate = Decimal.Round(Dec(e("CurrSarf")), 4)
-                            invoice.Expenses.Add(New VelratoOfflineExpenseRow With {
+                            invoice.Expenses.Add(New SilaOfflineExpenseRow With {
                                 .AccountId = Lng(e("TreeID")),
                                 .CurrencyId = Lng(e("CurrID")),
                                 .Rate = If(rate > 0D, rate.ToString("0.####", Inv), ""),
@@ -1048,7 +1048,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
                         ' With no expense rows, an empty list and the mode are sent only when
                         ' StateEmptyExpenses is set and TreeJardType is 1. Otherwise Expenses is
                         ' left alone.
-                        invoice.Expenses = New List(Of VelratoOfflineExpenseRow)()
+                        invoice.Expenses = New List(Of SilaOfflineExpenseRow)()
                         Dim baseMode = If(headerHas("ExpenseAllocationMode"), Lng(h("ExpenseAllocationMode")), 0L)
                         invoice.ExpenseMode = CInt(If(baseMode < 0 OrElse baseMode > 2, 0L, baseMode))
                     End If
@@ -1228,11 +1228,11 @@ Public NotInheritable Class VelratoBranchOutboxReader
         If _hasLinkTable Then
             ' Where the link table exists this list is always set. It stays empty when no settled
             ' invoice resolves to a reference or an id.
-            m.InvoiceLinks = New List(Of VelratoOfflineInvoiceLink)()
+            m.InvoiceLinks = New List(Of SilaOfflineInvoiceLink)()
             For Each link As DataRow In Me.Table(
                 "SELECT ISNULL(FatoraID,0) f,ISNULL(FatoraDocumentType,0) t FROM TblEsalAndFatora" &
                 " WHERE EsalID=" & S(d.Id) & " AND EsalDocumentType=" & S(d.Sheet) & " ORDER BY IDNumber").Rows
-                Dim reference As New VelratoOfflineInvoiceLink With {.SheetId = Lng(link("t"))}
+                Dim reference As New SilaOfflineInvoiceLink With {.SheetId = Lng(link("t"))}
                 NameInvoice(reference.SheetId, Lng(link("f")), reference.Ref, reference.Id)
                 If reference.Ref <> "" OrElse reference.Id > 0 Then m.InvoiceLinks.Add(reference)
             Next
@@ -1253,7 +1253,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
                 "SELECT TOP(1) EsalID, DocumentType FROM TblEsal WHERE EsalSarfWelvezoDriver=" & S(d.Id) &
                 " AND EsalSarfTypeWelvezoDriver=" & S(d.Sheet) & " AND ISNULL(Del,0)<>1 ORDER BY EsalID")
             If guide.Rows.Count = 1 Then
-                Dim link As New VelratoOfflineInvoiceLink With {.SheetId = Lng(guide.Rows(0)("DocumentType"))}
+                Dim link As New SilaOfflineInvoiceLink With {.SheetId = Lng(guide.Rows(0)("DocumentType"))}
                 Dim reference As String = Nothing
                 Dim resolver = Me.ReceiptRefOf
                 If resolver IsNot Nothing Then reference = resolver(link.SheetId, Lng(guide.Rows(0)("EsalID")))
@@ -1368,7 +1368,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
                                   ref As String, device As String, stamp As DateTime, localDate As String) As String
         Dim t = Me.Table(
             "SELECT * FROM TblFatoraHaraka WHERE FatoraID=" & S(d.Id) & " AND DocumentType=" & S(d.Sheet) & " ORDER BY IDNumber")
-        Dim jard As New VelratoOfflineJardCapture With {
+        Dim jard As New SilaOfflineJardCapture With {
             .SheetId = d.Sheet,
             .StoreId = CInt(Lng(h("StoreID"))),
             .CountDate = d.DocDate.ToString("yyyy-MM-dd", Inv),
@@ -1382,7 +1382,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
             If unit <= 0D Then unit = 1D
             Dim counted = Dec(l("KmiaJard"))
             ' The count is stated in units: 24 counted at a unit size of 12 sends "2".
-            Dim line As New VelratoOfflineJardLine With {
+            Dim line As New SilaOfflineJardLine With {
                 .LineId = "h" & S(Lng(l("IDNumber"))),
                 .ItemId = CInt(Lng(l("ItemID"))),
                 .UnitId = CInt(Lng(l("UnitID"))),
@@ -1395,7 +1395,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
             line.BranchBook = D3(Decimal.Round(counted + Dec(l("KmiaPay")) - Dec(l("KmiaShra")), 3))
             jard.Lines.Add(line)
         Next
-        Return VelratoOfflinePayloads.BuildJard(jard)
+        Return SilaOfflinePayloads.BuildJard(jard)
     End Function
 
     Private Function MemoPayload(d As VelratoBranchOutboxDocument, ref As String, device As String,
@@ -1405,7 +1405,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
         Dim lines = Me.Table(
             "SELECT * FROM TblItemJardMemoLine WHERE SessionID=" & S(d.Id) &
             " AND ISNULL(Del,0)<>1 AND ISNULL(JardDone,0)=1 ORDER BY JardSessionLineID")
-        Dim count As New VelratoOfflineCountCapture With {
+        Dim count As New SilaOfflineCountCapture With {
             .SheetId = Lng(h("SheetID")),
             .StoreId = CInt(Lng(h("StoreID"))),
             .Note = Txt(h("Note"), 500),
@@ -1415,7 +1415,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
             .Device = device,
             .CapturedUtc = stamp,
             .LocalDate = localDate}
-        count.BranchBooks = New List(Of VelratoOfflineCountBook)()
+        count.BranchBooks = New List(Of SilaOfflineCountBook)()
         If Not IsDBNull(h("ApprovalDate")) Then
             count.BranchApprovedDate = CDate(h("ApprovalDate")).ToString("yyyy-MM-dd", Inv)
         End If
@@ -1455,7 +1455,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
             End If
             count.Lines.Add(line)
             ' The branch book of the item, including the movements after the count.
-            Dim book As New VelratoOfflineCountBook With {.ItemId = Lng(l("ItemID"))}
+            Dim book As New SilaOfflineCountBook With {.ItemId = Lng(l("ItemID"))}
             If Not String.IsNullOrEmpty(line.ItemRef) Then
                 book.ItemRef = line.ItemRef
                 book.ItemId = 0
@@ -1467,7 +1467,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
             book.Book = D3(Decimal.Round(Dec(l("BookKmia")) + Dec(l("MovementAfterCount")), 3))
             count.BranchBooks.Add(book)
         Next
-        Return VelratoOfflinePayloads.BuildCount(count)
+        Return SilaOfflinePayloads.BuildCount(count)
     End Function
 
     Private Function TransferPayload(d As VelratoBranchOutboxDocument, ref As String, device As String,
@@ -1511,7 +1511,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
             If h.Table.Columns.Contains("ProjectItemID") Then transfer.ProjectItemId = Lng(h("ProjectItemID"))
         End If
         transfer.Classification = ClassificationOf(h)
-        Return VelratoBranchReplayPayloads.BuildTransfer(transfer)
+        Return SilaBranchReplayPayloads.BuildTransfer(transfer)
     End Function
 
     Private Function CurrencyPayload(d As VelratoBranchOutboxDocument, ref As String, device As String,
@@ -1607,7 +1607,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
             End If
         End If
         currency.Classification = ClassificationOf(h)
-        Return VelratoBranchReplayPayloads.BuildCurrency(currency)
+        Return SilaBranchReplayPayloads.BuildCurrency(currency)
     End Function
 
     Private Function ManufacturingPayload(d As VelratoBranchOutboxDocument, h As DataRow, lines As DataTable,
@@ -1791,8 +1791,8 @@ Public NotInheritable Class VelratoBranchOutboxReader
         manufacturing.ExpenseReceipts = CInt(Lng(Value(
             "SELECT COUNT(*) FROM TblEsal WHERE FatoraMasrofID=" & S(d.Id) & " AND FatoraType=" &
             S(d.Sheet) & " AND ISNULL(Del,0)<>1 AND ISNULL(DocumentWait,0)=0")))
-        validation.AddRange(VelratoOfflinePayloads.ValidateManufacturing(manufacturing))
-        Return VelratoOfflinePayloads.BuildManufacturing(manufacturing)
+        validation.AddRange(SilaOfflinePayloads.ValidateManufacturing(manufacturing))
+        Return SilaOfflinePayloads.BuildManufacturing(manufacturing)
     End Function
 
     ''' <summary>The item reference and unit line of an item, where the resolver knows them;

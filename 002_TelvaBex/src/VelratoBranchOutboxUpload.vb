@@ -58,7 +58,7 @@ Public NotInheritable Class VelratoBranchOutboxUpload
     Public Const AutoUploadProcessBudgetSeconds As Integer = 90
 
     Public Shared Function StoreFolderFor(branchConnectionString As String) As String
-        Return VelratoBranchMachineStore.FolderFor(VelratoBranchOutboxHost.StoreKeyFor(branchConnectionString))
+        Return VelratoBranchMachineStore.FolderFor(SilaBranchOutboxHost.StoreKeyFor(branchConnectionString))
     End Function
 
     Public Shared Sub SaveLink(storeFolder As String, link As SilaBranchCompanyLinkData)
@@ -151,7 +151,7 @@ Public NotInheritable Class VelratoBranchOutboxUpload
 
     Public Shared Function TryOpenOutboxStore(branchConnectionString As String, ByRef reason As String) As VelratoOfflineStore
         reason = String.Empty
-        Return VelratoBranchMachineStore.TryOpen(VelratoBranchOutboxHost.StoreKeyFor(branchConnectionString), reason, False)
+        Return VelratoBranchMachineStore.TryOpen(SilaBranchOutboxHost.StoreKeyFor(branchConnectionString), reason, False)
     End Function
 
     Friend Shared Function OpenOutboxStoreForSend(branchConnectionString As String, interactiveStoreWait As Boolean, ByRef reason As String) As VelratoOfflineStore
@@ -181,7 +181,7 @@ Public NotInheritable Class VelratoBranchOutboxUpload
                 Return False
             End If
             Dim result As VelratoOfflineProvisionResult = VelratoOfflineSync.ProvisionDevice(
-                companyConnectionString, 0, False, store, VelratoOfflineDesk.MachineHash())
+                companyConnectionString, 0, False, store, SilaOfflineDesk.MachineHash())
             ' "already" counts as success, so calling this again is harmless.
             If result.Status = "ok" OrElse result.Status = "already" Then Return True
             message = result.Status
@@ -324,7 +324,7 @@ Public NotInheritable Class VelratoBranchOutboxUpload
     Public Shared Function ReadAnswersIfWaiting(branchConnectionString As String) As Integer
         If Interlocked.Exchange(_answersBusy, 1) = 1 Then Return -1
         Try
-            Dim counts As VelratoBranchOutboxCounts = VelratoBranchOutbox.ReadCounts(branchConnectionString)
+            Dim counts As SilaBranchOutboxCounts = VelratoBranchOutbox.ReadCounts(branchConnectionString)
             If counts Is Nothing OrElse Not counts.CaptureInstalled OrElse
                counts.Sent + counts.WaitingAtCompany <= 0 Then Return 0
             Dim reason As String = String.Empty
@@ -351,7 +351,7 @@ Public NotInheritable Class VelratoBranchOutboxUpload
                     End If
                 End If
             End Using
-            If mailboxOnly Then Return VelratoBranchMailboxTransport.ReadAnswersOnly(branchConnectionString)
+            If mailboxOnly Then Return SilaBranchMailboxTransport.ReadAnswersOnly(branchConnectionString)
             Return -1
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             Trace.WriteLine("Branch outbox answers only: " & ex.GetType().Name)
@@ -394,7 +394,7 @@ Public NotInheritable Class VelratoBranchOutboxUpload
 
     Private Shared Sub MailboxPassQuietly(branchConnectionString As String)
         Try
-            Dim mailboxResult As VelratoBranchMailboxResult = VelratoBranchMailboxTransport.Run(
+            Dim mailboxResult As VelratoBranchMailboxResult = SilaBranchMailboxTransport.Run(
                 Nothing, branchConnectionString, False, Nothing, CancellationToken.None)
             If mailboxResult Is Nothing OrElse
                mailboxResult.Status = "off" OrElse
@@ -447,7 +447,7 @@ Public NotInheritable Class VelratoBranchOutboxUpload
             End SyncLock
 
             If AlwaysLocalMode(branchConnectionString) Then Return
-            If Not VelratoBranchMachineStore.HasProvisionedStore(VelratoBranchOutboxHost.StoreKeyFor(branchConnectionString)) Then Return
+            If Not VelratoBranchMachineStore.HasProvisionedStore(SilaBranchOutboxHost.StoreKeyFor(branchConnectionString)) Then Return
 
             Dim reason As String = String.Empty
             Dim mailboxWork As Boolean = False
@@ -474,7 +474,7 @@ Public NotInheritable Class VelratoBranchOutboxUpload
                     Using store As VelratoOfflineStore = TryOpenOutboxStore(branchConnectionString, reconcileReason)
                         If store IsNot Nothing Then
                             ' Reconciliation is told whether this pass moved anything.
-                            VelratoBranchReconcile.RunIfDue(branchConnectionString,
+                            SilaBranchReconcile.RunIfDue(branchConnectionString,
                                                          CompanyConnectionString(link), store,
                                                          uploadResult.Deposited > 0 OrElse uploadResult.Done > 0 OrElse
                                                          uploadResult.Processed > 0)
@@ -502,7 +502,7 @@ Public NotInheritable Class VelratoBranchOutboxUpload
 
     Private Shared Function AlwaysLocalMode(branchConnectionString As String) As Boolean
         Try
-            Dim seedLink As VelratoBranchSeedLink = VelratoBranchSeedService.ReadCompanyLink(branchConnectionString)
+            Dim seedLink As VelratoBranchSeedLink = SilaBranchSeedService.ReadCompanyLink(branchConnectionString)
             ' A missing seed link or any error counts as not always-local, so uploads
             ' continue.
             If seedLink Is Nothing OrElse String.IsNullOrWhiteSpace(seedLink.Database) Then Return False

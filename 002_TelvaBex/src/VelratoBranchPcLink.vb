@@ -210,7 +210,7 @@ Public NotInheritable Class VelratoBranchPcLink
             End If
             ' The reset block applies only to a PC without a profile. An existing profile is
             ' compared and updated without this check.
-            If profile Is Nothing AndAlso VelratoBranchReset.IsBlocked(companyDatabase, selectedEntry.RegisteredUtc) Then
+            If profile Is Nothing AndAlso SilaBranchReset.IsBlocked(companyDatabase, selectedEntry.RegisteredUtc) Then
                 Return Made("none", CInt(selectedBranchID), String.Empty)
             End If
 
@@ -219,7 +219,7 @@ Public NotInheritable Class VelratoBranchPcLink
                 branchNames.TryGetValue(selectedBranchID, branchName)
                 Dim fresh = ProfileFor(companyDatabase, branchName, selectedEntry)
                 ' The identity is captured only when a profile is written.
-                fresh.RememberedIdentity = VelratoBranchStartupIdentity.CaptureCurrent(companyDatabase)
+                fresh.RememberedIdentity = SilaBranchStartupIdentity.CaptureCurrent(companyDatabase)
                 ' The secret goes to the store separately, and the profile object carries none.
                 SaveProfile(fresh, selectedEntry.LoginSecret)
                 Return Made("saved", selectedEntry.BranchID,

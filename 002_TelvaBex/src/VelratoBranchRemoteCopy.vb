@@ -223,7 +223,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
             Dim localCs = DatabaseCs(If(String.IsNullOrWhiteSpace(localProfile.RestoreConnectionString),
                 MaintenanceConnection(localProfile), localProfile.RestoreConnectionString), localProfile.Database)
 
-            If Not VelratoBranchOutboxHost.IsServerPc(localCs) Then
+            If Not SilaBranchOutboxHost.IsServerPc(localCs) Then
 
                 Return Stopped(result, "failed", NotHereLine, "not-server-pc")
 
@@ -234,11 +234,11 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
             Dim exists As Boolean
             Dim previous As VelratoBranchSeedState = Nothing
 
-            Using localMaster = New SqlConnection(VelratoBranchSeedService.MasterConnection(localCs))
+            Using localMaster = New SqlConnection(SilaBranchSeedService.MasterConnection(localCs))
 
                 localMaster.Open()
 
-                exists = VelratoBranchSeedService.Scalar(localMaster, "SELECT DB_ID(@d)", "@d", localProfile.Database) IsNot Nothing
+                exists = SilaBranchSeedService.Scalar(localMaster, "SELECT DB_ID(@d)", "@d", localProfile.Database) IsNot Nothing
 
                 ' The work folder is prepared over the master connection because it asks this
                 ' server for its service account, to grant it folder access.
@@ -250,7 +250,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
 
                 ' A refresh of an existing database is vetted first, so a failed check returns
                 ' before anything is downloaded.
-                Dim check = VelratoBranchSeedService.CheckRefresh(localCs, localProfile.Database, 0)
+                Dim check = SilaBranchSeedService.CheckRefresh(localCs, localProfile.Database, 0)
 
                 If Not check.Ok Then
 
@@ -295,7 +295,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
 
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
 
-            Return Stopped(result, "failed", FailedLine, "BRANCH_REMOTE_FAILED " & VelratoBranchSeedService.SqlNumbers(ex))
+            Return Stopped(result, "failed", FailedLine, "BRANCH_REMOTE_FAILED " & SilaBranchSeedService.SqlNumbers(ex))
 
         Finally
             ' An empty work means the exit came before PrepareWorkFolder returned.
@@ -310,7 +310,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
 
         ' files must hold at least one path. files(0) is the main backup and the rest are extra
         ' stripes.
-        Dim seedOptions As VelratoBranchSeedOptions = New VelratoBranchSeedOptions() With {
+        Dim seedOptions As SilaBranchSeedOptions = New SilaBranchSeedOptions() With {
             .ServerConnectionString = localCs,
             .BackupPath = files(0),
             .TargetDatabase = localProfile.Database,
@@ -350,7 +350,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
 
         seedOptions.Progress = Sub(text) Say(progress, text)
 
-        Dim answer As SilaBranchSeedResult = If(exists, VelratoBranchSeedService.Refresh(seedOptions), VelratoBranchSeedService.Seed(seedOptions))
+        Dim answer As SilaBranchSeedResult = If(exists, SilaBranchSeedService.Refresh(seedOptions), SilaBranchSeedService.Seed(seedOptions))
 
         ' Seeded reflects seed versus refresh even when the operation failed.
         result.Seeded = Not exists
@@ -390,7 +390,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
 
             Try
 
-                VelratoBranchCompanyLink.TryAdopt(DatabaseCs(localCs, localProfile.Database))
+                SilaBranchCompanyLink.TryAdopt(DatabaseCs(localCs, localProfile.Database))
 
             Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
                 Trace.WriteLine("VELRATO_BRANCH_ADOPT_FAILED " & ex.GetType().Name)
@@ -452,7 +452,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
 
     Private Shared Function DatabaseCs(connectionString As String, database As String) As String
 
-        Return VelratoBranchSeedService.DatabaseConnection(connectionString, database)
+        Return SilaBranchSeedService.DatabaseConnection(connectionString, database)
 
     End Function
 
@@ -500,7 +500,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
 
         Try
 
-            Using server = New SqlConnection(VelratoBranchSeedService.MasterConnection(connectionString))
+            Using server = New SqlConnection(SilaBranchSeedService.MasterConnection(connectionString))
 
                 server.Open()
 
@@ -539,7 +539,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
             Dim bracketed As String = "[" & account.Replace("]", "]]") & "]"
             Dim quoted As String = "N'" & account.Replace("'", "''") & "'"
 
-            Using server = New SqlConnection(VelratoBranchSeedService.MasterConnection(adminConnectionString))
+            Using server = New SqlConnection(SilaBranchSeedService.MasterConnection(adminConnectionString))
 
                 server.Open()
 
@@ -690,7 +690,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
             ' ignored and the Authenticated Users rule below is used instead.
             Try
 
-                service = Convert.ToString(VelratoBranchSeedService.Scalar(localMaster, "SELECT service_account FROM sys.dm_server_services WHERE process_id=CONVERT(int,SERVERPROPERTY('ProcessID'))"), CultureInfo.InvariantCulture)
+                service = Convert.ToString(SilaBranchSeedService.Scalar(localMaster, "SELECT service_account FROM sys.dm_server_services WHERE process_id=CONVERT(int,SERVERPROPERTY('ProcessID'))"), CultureInfo.InvariantCulture)
 
             Catch e As SqlException
 
@@ -788,7 +788,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
             Throw New RemoteStop("failed", IncompleteLine, "no company database")
         End If
 
-        Using login As SqlConnection = New SqlConnection(VelratoBranchSeedService.MasterConnection(companyCs))
+        Using login As SqlConnection = New SqlConnection(SilaBranchSeedService.MasterConnection(companyCs))
 
             ' A failed login is split into refused credentials and an unreachable server, which
             ' get different user lines.
@@ -798,21 +798,21 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
             Catch ex As SqlException
 
                 If IsAuthFailure(ex) Then
-                    Throw New RemoteStop("failed", RefusedLine, "company login " & VelratoBranchSeedService.SqlNumbers(ex))
+                    Throw New RemoteStop("failed", RefusedLine, "company login " & SilaBranchSeedService.SqlNumbers(ex))
                 End If
-                Throw New RemoteStop("failed", UnreachableLine, "company unreachable " & VelratoBranchSeedService.SqlNumbers(ex))
+                Throw New RemoteStop("failed", UnreachableLine, "company unreachable " & SilaBranchSeedService.SqlNumbers(ex))
 
             End Try
 
             ' sysadmin skips both permission checks. Otherwise the login needs ADMINISTER BULK
             ' OPERATIONS, for the OPENROWSET BULK reads, and BACKUP DATABASE on the source
             ' database.
-            Dim sysadmin As Boolean = Convert.ToInt32(VelratoBranchSeedService.Scalar(login, "SELECT CONVERT(int,ISNULL(IS_SRVROLEMEMBER('sysadmin'),0))"), CultureInfo.InvariantCulture) = 1
+            Dim sysadmin As Boolean = Convert.ToInt32(SilaBranchSeedService.Scalar(login, "SELECT CONVERT(int,ISNULL(IS_SRVROLEMEMBER('sysadmin'),0))"), CultureInfo.InvariantCulture) = 1
 
-            If Not sysadmin AndAlso Convert.ToInt32(VelratoBranchSeedService.Scalar(login, "SELECT CONVERT(int,ISNULL(HAS_PERMS_BY_NAME(NULL,NULL,'ADMINISTER BULK OPERATIONS'),0))"), CultureInfo.InvariantCulture) <> 1 Then
+            If Not sysadmin AndAlso Convert.ToInt32(SilaBranchSeedService.Scalar(login, "SELECT CONVERT(int,ISNULL(HAS_PERMS_BY_NAME(NULL,NULL,'ADMINISTER BULK OPERATIONS'),0))"), CultureInfo.InvariantCulture) <> 1 Then
                 Throw New RemoteStop("no_right", NoRightLine, "no ADMINISTER BULK OPERATIONS")
             End If
-            If Not sysadmin AndAlso Convert.ToInt32(VelratoBranchSeedService.Scalar(login, "SELECT CONVERT(int,ISNULL(HAS_PERMS_BY_NAME(@d,'DATABASE','BACKUP DATABASE'),0))", "@d", source), CultureInfo.InvariantCulture) <> 1 Then
+            If Not sysadmin AndAlso Convert.ToInt32(SilaBranchSeedService.Scalar(login, "SELECT CONVERT(int,ISNULL(HAS_PERMS_BY_NAME(@d,'DATABASE','BACKUP DATABASE'),0))", "@d", source), CultureInfo.InvariantCulture) <> 1 Then
                 Throw New RemoteStop("no_right", NoRightLine, "no BACKUP DATABASE")
             End If
 
@@ -890,7 +890,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
             ' Lookup order: the registry BackupDirectory, then the default backup path, then the
             ' default data path. A SqlException on the registry read is ignored and the next
             ' source is tried.
-            Dim read As DataTable = VelratoBranchSeedService.Table(m, "DECLARE @d nvarchar(4000); EXEC master.dbo.xp_instance_regread N'HKEY_LOCAL_MACHINE',N'Software\Microsoft\MSSQLServer\MSSQLServer',N'BackupDirectory',@d OUTPUT; SELECT @d;")
+            Dim read As DataTable = SilaBranchSeedService.Table(m, "DECLARE @d nvarchar(4000); EXEC master.dbo.xp_instance_regread N'HKEY_LOCAL_MACHINE',N'Software\Microsoft\MSSQLServer\MSSQLServer',N'BackupDirectory',@d OUTPUT; SELECT @d;")
 
             If read.Rows.Count = 1 AndAlso Not read.Rows(0).IsNull(0) Then
 
@@ -904,12 +904,12 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
 
         If String.IsNullOrWhiteSpace(folder) Then
 
-            folder = VelratoBranchSeedService.DefaultPath(m, "InstanceDefaultBackupPath")
+            folder = SilaBranchSeedService.DefaultPath(m, "InstanceDefaultBackupPath")
 
         End If
 
         If String.IsNullOrWhiteSpace(folder) Then
-            folder = VelratoBranchSeedService.DefaultPath(m, "InstanceDefaultDataPath")
+            folder = SilaBranchSeedService.DefaultPath(m, "InstanceDefaultDataPath")
         End If
 
         If String.IsNullOrWhiteSpace(folder) Then
@@ -973,9 +973,9 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
     Private Shared Sub DeleteRemote(m As SqlConnection, remotePath As String)
         Try
             ' A failed delete is only traced and the server file stays.
-            VelratoBranchSeedService.Exec(m, "EXEC master.dbo.xp_delete_file 0,@p;", "@p", remotePath)
+            SilaBranchSeedService.Exec(m, "EXEC master.dbo.xp_delete_file 0,@p;", "@p", remotePath)
         Catch ex As SqlException
-            Trace.WriteLine("VELRATO_BRANCH_REMOTE_FILE_STAYS " & VelratoBranchSeedService.SqlNumbers(ex))
+            Trace.WriteLine("VELRATO_BRANCH_REMOTE_FILE_STAYS " & SilaBranchSeedService.SqlNumbers(ex))
         End Try
     End Sub
 
@@ -1164,10 +1164,10 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
                 server.Open()
                 ' The table is checked first, so a company database without it is left untouched.
                 ' A branch with no row updates nothing.
-                VelratoBranchSeedService.Exec(server, "IF OBJECT_ID(N'dbo.TblVelratoBranchLocalCopy',N'U') IS NOT NULL EXEC sys.sp_executesql N'UPDATE dbo.TblVelratoBranchLocalCopy SET LastRefreshUtc=@u WHERE BranchID=@b',N'@u datetime2,@b int',@u=@when,@b=@branch;", "@when", whenUtc, "@branch", branchId)
+                SilaBranchSeedService.Exec(server, "IF OBJECT_ID(N'dbo.TblVelratoBranchLocalCopy',N'U') IS NOT NULL EXEC sys.sp_executesql N'UPDATE dbo.TblVelratoBranchLocalCopy SET LastRefreshUtc=@u WHERE BranchID=@b',N'@u datetime2,@b int',@u=@when,@b=@branch;", "@when", whenUtc, "@branch", branchId)
             End Using
         Catch ex As SqlException
-            Trace.WriteLine("VELRATO_BRANCH_REGISTRY_NOTE_PENDING " & VelratoBranchSeedService.SqlNumbers(ex))
+            Trace.WriteLine("VELRATO_BRANCH_REGISTRY_NOTE_PENDING " & SilaBranchSeedService.SqlNumbers(ex))
         End Try
     End Sub
 
@@ -1336,7 +1336,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
     ''' registration failure line.
     ''' </summary>
     Public Shared Function CloudRegisterLine(ex As Exception) As String
-        Dim cloud = TryCast(ex, VelratoCloudRequestException)
+        Dim cloud = TryCast(ex, SilaCloudRequestException)
         If cloud IsNot Nothing Then
             Select Case cloud.ServerCode
                 Case "BRANCH_COPY_PAID_ONLY"
@@ -1427,7 +1427,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
 
         Try
 
-            address = VelratoCloudPolicy.ServiceUri(cloud.ServiceUrl)
+            address = SilaCloudPolicy.ServiceUri(cloud.ServiceUrl)
 
         Catch ex As InvalidOperationException
 
@@ -1537,7 +1537,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
         Dim address As Uri
 
         Try
-            address = VelratoCloudPolicy.ServiceUri(cloud.ServiceUrl)
+            address = SilaCloudPolicy.ServiceUri(cloud.ServiceUrl)
         Catch ex As InvalidOperationException
             Throw New RemoteStop("failed", CloudDeviceRefusedLine, "cloud device refused address")
         End Try
@@ -1727,7 +1727,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
         Dim address As Uri
 
         Try
-            address = VelratoCloudPolicy.ServiceUri(cloud.ServiceUrl)
+            address = SilaCloudPolicy.ServiceUri(cloud.ServiceUrl)
         Catch ex As InvalidOperationException
             Return False
         End Try

@@ -114,13 +114,13 @@ Public NotInheritable Class VelratoBranchReservationPayloads
         If model.CostCenterId > 0 Then root("cost_center_id") = model.CostCenterId
         ' Blank or whitespace amount and component values become "0", so these four keys are
         ' always present. A blank discount is left out instead.
-        root("amount") = VelratoOfflinePayloads.Decimal3(If(String.IsNullOrWhiteSpace(model.Amount), "0", model.Amount))
-        If Not String.IsNullOrWhiteSpace(model.Discount) Then root("discount") = VelratoOfflinePayloads.Decimal3(model.Discount)
+        root("amount") = SilaOfflinePayloads.Decimal3(If(String.IsNullOrWhiteSpace(model.Amount), "0", model.Amount))
+        If Not String.IsNullOrWhiteSpace(model.Discount) Then root("discount") = SilaOfflinePayloads.Decimal3(model.Discount)
         ' A Nothing note is sent as an empty string and is not trimmed.
         root("note") = If(model.Note, "")
-        root("naqaba_amount") = VelratoOfflinePayloads.Decimal3(If(String.IsNullOrWhiteSpace(model.NaqabaAmount), "0", model.NaqabaAmount))
-        root("balady_amount") = VelratoOfflinePayloads.Decimal3(If(String.IsNullOrWhiteSpace(model.BaladyAmount), "0", model.BaladyAmount))
-        root("driver_amount") = VelratoOfflinePayloads.Decimal3(If(String.IsNullOrWhiteSpace(model.DriverAmount), "0", model.DriverAmount))
+        root("naqaba_amount") = SilaOfflinePayloads.Decimal3(If(String.IsNullOrWhiteSpace(model.NaqabaAmount), "0", model.NaqabaAmount))
+        root("balady_amount") = SilaOfflinePayloads.Decimal3(If(String.IsNullOrWhiteSpace(model.BaladyAmount), "0", model.BaladyAmount))
+        root("driver_amount") = SilaOfflinePayloads.Decimal3(If(String.IsNullOrWhiteSpace(model.DriverAmount), "0", model.DriverAmount))
         root("driver_cost") = model.DriverCost
         ' Only Nothing omits the key, so an empty name is still sent as "".
         If model.CreditAccountName IsNot Nothing Then root("credit_account_name") = model.CreditAccountName

@@ -152,7 +152,7 @@ Public NotInheritable Class VelratoBranchScope
     Public Shared Function IsOtherBranchBook(sheetBranchId As Long) As Boolean
         ' The shared book (0 or negative) and the current branch's own book never count as
         ' another branch.
-        Return VelratoBranchSession.Active() AndAlso sheetBranchId > 0 AndAlso sheetBranchId <> CurrentBranchID
+        Return SilaBranchSession.Active() AndAlso sheetBranchId > 0 AndAlso sheetBranchId <> CurrentBranchID
     End Function
 
     ''' <summary>
@@ -161,7 +161,7 @@ Public NotInheritable Class VelratoBranchScope
     ''' column is missing, no row matches, or several rows match.
     ''' </summary>
     Public Shared Function SingleSessionBranchBook(books As DataTable, Optional column As String = "BranchID") As DataRow
-        If books Is Nothing OrElse Not VelratoBranchSession.Active() OrElse Not books.Columns.Contains(column) Then
+        If books Is Nothing OrElse Not SilaBranchSession.Active() OrElse Not books.Columns.Contains(column) Then
             Return Nothing
         End If
 
@@ -200,7 +200,7 @@ Public NotInheritable Class VelratoBranchScope
         ' later rows.
         label = If(sheetBranchId = CurrentBranchID,
                    CurrentBranchName,
-                   VelratoDimensionUi.BranchName(sheetBranchId))
+                   SilaDimensionUi.BranchName(sheetBranchId))
         If memo IsNot Nothing Then
             memo(sheetBranchId) = label
         End If
@@ -214,7 +214,7 @@ Public NotInheritable Class VelratoBranchScope
     ''' </summary>
     ''' <param name="qualifiedColumn">Sheet branch column to label.</param>
     Public Shared Function BookBranchPickerColumn(Optional qualifiedColumn As String = "TblSheet.BranchID") As String
-        If Not VelratoBranchSession.Active() Then
+        If Not SilaBranchSession.Active() Then
             Return ""
         End If
 
@@ -229,7 +229,7 @@ Public NotInheritable Class VelratoBranchScope
     ''' the branch session is active.
     ''' </summary>
     Public Shared Sub ShowBookBranchColumn(picker As FrmSearch)
-        If picker Is Nothing OrElse Not VelratoBranchSession.Active() Then
+        If picker Is Nothing OrElse Not SilaBranchSession.Active() Then
             Return
         End If
 
@@ -381,12 +381,12 @@ Public NotInheritable Class VelratoBranchScope
 
         ' Lifetime is two minutes, measured in UTC.
         Dim snap As New ScopeSnapshot With {.Key = key, .Expires = DateTime.UtcNow.AddMinutes(2)}
-        snap.Enabled = VelratoBranchSession.FeatureEnabledStrict()
+        snap.Enabled = SilaBranchSession.FeatureEnabledStrict()
         ' With the feature off the snapshot reads as see-all, and Allowed and Work stay
         ' Nothing.
-        snap.SeeAll = Not snap.Enabled OrElse VelratoBranchSession.CanSeeAllBranches()
+        snap.SeeAll = Not snap.Enabled OrElse SilaBranchSession.CanSeeAllBranches()
         If snap.Enabled Then
-            snap.MainId = VelratoBranchSession.MainBranchId(connKey)
+            snap.MainId = SilaBranchSession.MainBranchId(connKey)
         End If
 
         ' When enabled, an unresolvable main branch throws. Every public caller catches this
@@ -396,14 +396,14 @@ Public NotInheritable Class VelratoBranchScope
         End If
 
         If snap.Enabled AndAlso Not snap.SeeAll Then
-            Dim allowed = VelratoBranchSession.AllowedBranchIds(connKey)
+            Dim allowed = SilaBranchSession.AllowedBranchIds(connKey)
             ' ToList copies the ids, so the cached list does not follow later changes to the
             ' returned sequence.
             snap.Allowed = If(allowed Is Nothing, Nothing, allowed.ToList())
         End If
 
         If snap.Enabled Then
-            Dim work = VelratoBranchSession.WorkBranchIds(connKey)
+            Dim work = SilaBranchSession.WorkBranchIds(connKey)
             snap.Work = If(work Is Nothing, Nothing, work.ToList())
         End If
 
@@ -473,7 +473,7 @@ Public NotInheritable Class VelratoBranchScope
             End If
 
             ' Negative = unusable value; 0 = aggregate of the visible branches; positive = exact branch.
-            Dim selectedId As Long = VelratoDimensionTags.ToId(selectedBranch)
+            Dim selectedId As Long = SilaDimensionTags.ToId(selectedBranch)
             If selectedId < 0L Then
                 Return " AND 1=0 "
             ElseIf selectedId > 0L Then
@@ -529,7 +529,7 @@ Public NotInheritable Class VelratoBranchScope
     ''' no restriction.
     ''' </summary>
     Public Shared Function ReportCondition(qualifiedColumn As String, branchId As Object, mainBranchId As Long) As String
-        Dim selected As Long = VelratoDimensionTags.ToId(branchId)
+        Dim selected As Long = SilaDimensionTags.ToId(branchId)
         ' Unlike the other builders, 0 or an empty column adds no restriction.
         ' SelectedDocumentCondition only calls this with a positive, visible id.
         If selected <= 0 OrElse String.IsNullOrWhiteSpace(qualifiedColumn) Then

@@ -150,7 +150,7 @@ Public NotInheritable Class VelratoBranchServerMachine
                     ' بلا صلاحية قراءة السجل: يبقى اتصال الشبكة غير معروف
                 End Try
 
-                f.FreeMegabytes = VelratoBranchSeedService.FreeDataMegabytes(cn)
+                f.FreeMegabytes = SilaBranchSeedService.FreeDataMegabytes(cn)
             End Using
 
             If f.IsLocal Then

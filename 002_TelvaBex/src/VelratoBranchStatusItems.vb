@@ -111,17 +111,17 @@ Public NotInheritable Class VelratoBranchStatusItems
         _lost = False
         _returnReady = False
         _alwaysLocal = True
-        Dim waiting = If(pending > 0, VelratoBranchFallback.WaitingWords(pending, inCloud), String.Empty)
+        Dim waiting = If(pending > 0, SilaBranchFallback.WaitingWords(pending, inCloud), String.Empty)
         ' Both texts are built with this call's nowUtc. The "last sync" wording is refreshed only
         ' by calling this method again.
         _alwaysText = "يعمل على الفرع · " & VelratoBranchSync.LastSyncText(lastSyncUtc, nowUtc) &
             If(waiting.Length > 0, Separator & waiting, String.Empty)
         _alwaysHint = "يعمل على نسخة الفرع طوال اليوم" & ControlChars.CrLf &
             VelratoBranchSync.LastSyncText(lastSyncUtc, nowUtc) & ControlChars.CrLf &
-            VelratoBranchFallback.DataAsOfText(lastRefreshUtc) & ControlChars.CrLf &
+            SilaBranchFallback.DataAsOfText(lastRefreshUtc) & ControlChars.CrLf &
             If(pending > 0, waiting, "لا مستندات تنتظر الإرسال") & ControlChars.CrLf &
             "اضغط «مزامنة» لإرسال عملك واستلام بيانات الشركة."
-        _localColor = If(VelratoBranchFallback.IsStale(lastRefreshUtc, nowUtc), StaleColor, Color.DarkOrange)
+        _localColor = If(SilaBranchFallback.IsStale(lastRefreshUtc, nowUtc), StaleColor, Color.DarkOrange)
         ' The sync button is visible only in always-local mode. HideAlwaysLocal hides it again.
         SyncItem.Visibility = BarItemVisibility.Always
         Paint()
@@ -182,9 +182,9 @@ Public NotInheritable Class VelratoBranchStatusItems
         _lost = False
         ' A negative pending count is treated as 0.
         _localText = CompactLocalText(Math.Max(0L, pending), lastRefreshUtc, nowUtc, inCloud)
-        _localHint = VelratoBranchFallback.StatusText(True, Math.Max(0L, pending), inCloud) & " — " _
-            & VelratoBranchFallback.DataAsOfText(lastRefreshUtc)
-        _localColor = If(VelratoBranchFallback.IsStale(lastRefreshUtc, nowUtc), StaleColor, Color.DarkOrange)
+        _localHint = SilaBranchFallback.StatusText(True, Math.Max(0L, pending), inCloud) & " — " _
+            & SilaBranchFallback.DataAsOfText(lastRefreshUtc)
+        _localColor = If(SilaBranchFallback.IsStale(lastRefreshUtc, nowUtc), StaleColor, Color.DarkOrange)
         Paint()
     End Sub
 

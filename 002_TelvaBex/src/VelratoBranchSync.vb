@@ -234,7 +234,7 @@ Public NotInheritable Class VelratoBranchSync
             Return result
         End If
         ' The refresh waits until no pending documents remain in the outbox.
-        If If(PendingOverride IsNot Nothing, PendingOverride.Invoke(profile), VelratoBranchFallback.PendingDocuments(profile)) > 0L Then
+        If If(PendingOverride IsNot Nothing, PendingOverride.Invoke(profile), SilaBranchFallback.PendingDocuments(profile)) > 0L Then
             result.Line = SentPrefix(result.Sent) & "، وبقي مستندات لم تصل إلى الشركة بعد، فلم تُحدَّث بيانات الشركة. أعد المزامنة بعد لحظات."
             Return result
         End If
@@ -278,7 +278,7 @@ Public NotInheritable Class VelratoBranchSync
     Private Shared Function TryMailbox(profile As SilaBranchLocalProfile, session As VelratoBranchSyncSession, progress As Action(Of String), localCs As String, result As VelratoBranchSyncResult) As VelratoBranchSyncResult
         Dim mailbox As VelratoBranchMailboxResult
         Try
-            mailbox = VelratoBranchMailboxTransport.Run(profile, localCs, True, New DirectProgress(progress), Threading.CancellationToken.None, session)
+            mailbox = SilaBranchMailboxTransport.Run(profile, localCs, True, New DirectProgress(progress), Threading.CancellationToken.None, session)
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             Trace.TraceWarning("VELRATO_BRANCH_SYNC_MAILBOX_FAILED " & ex.GetType().Name)
             Return Nothing
@@ -381,8 +381,8 @@ Public NotInheritable Class VelratoBranchSync
         If profile Is Nothing OrElse Not profile.AlwaysLocal Then Return Nothing
         ' The probe runs on the thread pool. ConfigureAwait(False) means the continuation does not
         ' need the UI thread.
-        Dim reachable As VelratoBranchProbeResult = Await Task.Run(Function() VelratoBranchFallback.ProbeLocal(profile, 4)).ConfigureAwait(False)
-        Return New VelratoBranchDirectOpen() With {.Profile = profile, .CopyReachable = reachable = VelratoBranchProbeResult.Reachable}
+        Dim reachable As SilaBranchProbeResult = Await Task.Run(Function() SilaBranchFallback.ProbeLocal(profile, 4)).ConfigureAwait(False)
+        Return New VelratoBranchDirectOpen() With {.Profile = profile, .CopyReachable = reachable = SilaBranchProbeResult.Reachable}
     End Function
 
     ''' <summary>The button handler's entry point: runs the sync off the UI
@@ -407,15 +407,15 @@ Public NotInheritable Class VelratoBranchSync
                                      Return CBool(owner.Invoke(New Func(Of Boolean)(Function()
                                                                                          ' An active save or any unsaved document refuses the
                                                                                          ' refresh.
-                                                                                         If VelratoBranchFallback.SaveInProgress() _
-                                                                                             OrElse VelratoBranchFallback.AnyDocumentDirty(owner) Then Return False
+                                                                                         If SilaBranchFallback.SaveInProgress() _
+                                                                                             OrElse SilaBranchFallback.AnyDocumentDirty(owner) Then Return False
                                                                                          ' Off the copy there are no copy-bound screens to
                                                                                          ' close.
                                                                                          If Not onLocal Then Return True
                                                                                          Dim screen As Form = Application.OpenForms.OfType(Of FrmChoseCombany)().FirstOrDefault()
                                                                                          ' AfterRefresh reopens the shared connection only
                                                                                          ' when this close succeeded.
-                                                                                         closedMine = VelratoCompanyNavigation.CloseBusinessForms(owner, screen, keep)
+                                                                                         closedMine = SilaCompanyNavigation.CloseBusinessForms(owner, screen, keep)
                                                                                          Return closedMine
                                                                                      End Function)))
                                  End Function,
@@ -435,7 +435,7 @@ Public NotInheritable Class VelratoBranchSync
         ' Pools are cleared first so pooled connections opened before the refresh are discarded
         ' rather than reused.
         SqlConnection.ClearAllPools()
-        VelratoStartupConnectionDefaults.OpenCompanyConnection(connection, connectionString)
+        SilaStartupConnectionDefaults.OpenCompanyConnection(connection, connectionString)
     End Sub
 
 End Class

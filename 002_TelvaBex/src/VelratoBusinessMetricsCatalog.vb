@@ -22,7 +22,7 @@ Public NotInheritable Class VelratoBusinessMetricsCatalog
 
         Dim clean = VelratoCanonicalTerms.NormalizeArabic(If(value, "")).ToLowerInvariant()
         If clean <> "" Then
-            If VelratoBusinessRules.IsInventoryValueReportRequestText(clean) Then
+            If SilaBusinessRules.IsInventoryValueReportRequestText(clean) Then
                 Return "inventory_value_report"
             End If
 
@@ -45,7 +45,7 @@ Public NotInheritable Class VelratoBusinessMetricsCatalog
 
         Select Case d
             Case "sales"
-                Dim inventoryAnalyticsMeasure = VelratoBusinessRules.DetectInventoryAnalyticsMeasure(text)
+                Dim inventoryAnalyticsMeasure = SilaBusinessRules.DetectInventoryAnalyticsMeasure(text)
                 If inventoryAnalyticsMeasure <> "" Then Return inventoryAnalyticsMeasure
                 Dim salesProfitTerms = New String() {"ارباح فواتير المبيعات", "أرباح فواتير المبيعات", "ربح فواتير المبيعات", "هامش ربح المبيعات", "تقرير ربح المبيعات", "profit"}
                 If VelratoCanonicalTerms.ContainsAny(text, salesProfitTerms) Then Return "sales_invoice_profit_report"
@@ -57,7 +57,7 @@ Public NotInheritable Class VelratoBusinessMetricsCatalog
                 Return "purchase_total"
 
             Case "items", "inventory"
-                Dim inventoryAnalyticsMeasure = VelratoBusinessRules.DetectInventoryAnalyticsMeasure(text)
+                Dim inventoryAnalyticsMeasure = SilaBusinessRules.DetectInventoryAnalyticsMeasure(text)
                 If inventoryAnalyticsMeasure <> "" Then Return inventoryAnalyticsMeasure
                 If VelratoCanonicalTerms.ContainsAny(text, ItemCountTerms) OrElse a = "count" Then Return "item_count"
                 If VelratoCanonicalTerms.ContainsAny(text, New String() {"حركة", "تحرك", "دخل", "خرج", "وارد", "صادر", "وارد وصادر"}) OrElse a = "movement" Then Return "item_movement"
@@ -67,17 +67,17 @@ Public NotInheritable Class VelratoBusinessMetricsCatalog
                 Return "item_details"
 
             Case "receipts"
-                If VelratoBusinessRules.IsReceiptDetailBatchRequestText(text) Then Return "receipt_detail_batch"
-                If VelratoBusinessRules.IsReceiptDetailSingleRequestText(text) Then Return "receipt_detail"
+                If SilaBusinessRules.IsReceiptDetailBatchRequestText(text) Then Return "receipt_detail_batch"
+                If SilaBusinessRules.IsReceiptDetailSingleRequestText(text) Then Return "receipt_detail"
                 Return "receipt_movement_report"
 
             Case "journals"
-                If VelratoBusinessRules.IsJournalMovementGroupReportRequestText(text) Then Return "journal_movement_group_report"
+                If SilaBusinessRules.IsJournalMovementGroupReportRequestText(text) Then Return "journal_movement_group_report"
                 Return "journal_movement_report"
 
             Case "invoices"
-                If VelratoBusinessRules.IsInvoiceDetailBatchRequestText(text) Then Return "invoice_detail_batch"
-                If VelratoBusinessRules.IsInvoiceDetailSingleRequestText(text) Then Return "invoice_detail"
+                If SilaBusinessRules.IsInvoiceDetailBatchRequestText(text) Then Return "invoice_detail_batch"
+                If SilaBusinessRules.IsInvoiceDetailSingleRequestText(text) Then Return "invoice_detail"
                 Return "invoice_movement_report"
 
             Case "accounts"

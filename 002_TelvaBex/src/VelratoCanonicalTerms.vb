@@ -253,7 +253,7 @@ Public NotInheritable Class VelratoCostCenterResolver
 
         ' @term is the trimmed raw text, not normalised, so spelling variants such as "ة"/"ه" fall
         ' through to the approximate search.
-        Dim dt As DataTable = VelratoSqlExecutor.ExecuteLookup("SELECT TOP 20" & vbCr & vbLf &
+        Dim dt As DataTable = SilaSqlExecutor.ExecuteLookup("SELECT TOP 20" & vbCr & vbLf &
                       "  TreeCostID," & vbCr & vbLf &
                       "  TreeCostName," & vbCr & vbLf &
                       "  TreeCostNo," & vbCr & vbLf &
@@ -279,7 +279,7 @@ Public NotInheritable Class VelratoCostCenterResolver
                       logContext)
         ' Permissions are applied after TOP 20, so fewer than 20 rows, or none, may remain. The
         ' fuzzy search runs only when no permitted row survives.
-        dt = VelratoPermissionService.FilterCostCenterRows(dt, logContext)
+        dt = SilaPermissionService.FilterCostCenterRows(dt, logContext)
 
         If dt.Rows.Count = 0 Then
             dt = SearchApproximateCostCenters(searchText, logContext)
@@ -304,7 +304,7 @@ Public NotInheritable Class VelratoCostCenterResolver
 
     Public Shared Function LookupById(ByVal costCenterId As Integer, Optional ByVal logContext As SilaAiLogContext = Nothing) As VelratoEntityRef
         If costCenterId <= 0 Then Return Nothing
-        Dim dt As DataTable = VelratoSqlExecutor.ExecuteLookup("SELECT TOP 1" & vbCr & vbLf &
+        Dim dt As DataTable = SilaSqlExecutor.ExecuteLookup("SELECT TOP 1" & vbCr & vbLf &
                           "  TreeCostID," & vbCr & vbLf &
                           "  TreeCostName," & vbCr & vbLf &
                           "  TreeCostNo," & vbCr & vbLf &
@@ -319,14 +319,14 @@ Public NotInheritable Class VelratoCostCenterResolver
         ' Only deleted rows are excluded here, not hidden ones; access still goes through the
         ' permission check below.
         If dt.Rows.Count <> 1 Then Return Nothing
-        If Not VelratoPermissionService.CanUseCostCenterForCurrentContext(costCenterId, logContext) Then Return Nothing
+        If Not SilaPermissionService.CanUseCostCenterForCurrentContext(costCenterId, logContext) Then Return Nothing
         Return BuildEntity(dt.Rows(0), "picked")
     End Function
 
     Private Shared Function SearchApproximateCostCenters(ByVal term As String, ByVal logContext As SilaAiLogContext) As DataTable
         ' Only the first 200 rows by name, before permission filtering, are candidates; a cost
         ' center outside them is never suggested.
-        Dim allRows As DataTable = VelratoSqlExecutor.ExecuteLookup("SELECT TOP 200" & vbCr & vbLf &
+        Dim allRows As DataTable = SilaSqlExecutor.ExecuteLookup("SELECT TOP 200" & vbCr & vbLf &
                         "  TreeCostID," & vbCr & vbLf &
                         "  TreeCostName," & vbCr & vbLf &
                         "  TreeCostNo" & vbCr & vbLf &
@@ -337,7 +337,7 @@ Public NotInheritable Class VelratoCostCenterResolver
                         "ORDER BY TreeCostName",
                         New SqlClient.SqlParameter() {},
                         logContext)
-        allRows = VelratoPermissionService.FilterCostCenterRows(allRows, logContext)
+        allRows = SilaPermissionService.FilterCostCenterRows(allRows, logContext)
 
         Dim result As New DataTable()
         result.Columns.Add("TreeCostID", GetType(Integer))

@@ -25,8 +25,8 @@ Public NotInheritable Class VelratoCapturedReportReadScope
         Formats = VelratoNumberFormat.Capture(source)
         ' Formats must come from the same connection the executor uses now. Otherwise, one
         ' company's formats could be applied to another company's data.
-        If Not Formats.BelongsTo(VelratoSqlExecutor.GetConnectionString()) Then Throw New InvalidOperationException("ReportCompanyChanged")
-        Dim source_ctx = VelratoExecutionUserContext.Current
+        If Not Formats.BelongsTo(SilaSqlExecutor.GetConnectionString()) Then Throw New InvalidOperationException("ReportCompanyChanged")
+        Dim source_ctx = SilaExecutionUserContext.Current
         _actor = source_ctx.User
         _caption = source_ctx.UserCaption
         ' Copies are taken so later changes to the caller's context do not reach the captured
@@ -98,10 +98,10 @@ Public NotInheritable Class VelratoCapturedReportReadScope
 
         Public Sub New(value As VelratoCapturedReportReadScope)
             _previous = _current
-            _sqlLease = VelratoSqlExecutor.BeginCapturedReportRead(value._source)
+            _sqlLease = SilaSqlExecutor.BeginCapturedReportRead(value._source)
             Try
-                _identityLease = VelratoExecutionUserContext.BeginIsolatedScope()
-                Dim dst = VelratoExecutionUserContext.Current
+                _identityLease = SilaExecutionUserContext.BeginIsolatedScope()
+                Dim dst = SilaExecutionUserContext.Current
                 dst.User = value._actor
                 dst.UserCaption = value._caption
                 ' Every lease gets fresh copies, so reads inside it cannot alter the captured

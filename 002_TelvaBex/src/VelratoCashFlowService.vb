@@ -133,7 +133,7 @@ Public NotInheritable Class VelratoCashFlowService
     ''' otherwise the exception message.
     ''' </summary>
     Public Shared Function EnsureSchema() As String
-        VelratoCapturedFinancialRead.DemandWritesAllowed()
+        SilaCapturedFinancialRead.DemandWritesAllowed()
         Try
             Using connection As New SqlConnection(GetConnectionString())
                 connection.Open()
@@ -1304,7 +1304,7 @@ Public NotInheritable Class VelratoCashFlowService
             "       AND n.DocumentDate BETWEEN @FromDate AND @ToDate",
             "       AND ISNULL(n.IsQaidFirst,0)<>1 AND ISNULL(n.IsQaidLast,0)<>1 " & ActiveJournalFilter("q", "n") & cteBranchFilter, ")",
             "SELECT q.IDNumber, q.QaidID, n.DocumentType, n.DocumentID,",
-            If(VelratoDocumentClassification.IsRestrictedSession(),
+            If(SilaDocumentClassification.IsRestrictedSession(),
                 "CASE WHEN 1=1" & VelratoClassifiedStatementRows.RestrictedJournalCondition("n") & " THEN 1 ELSE 0 END AS RestrictedLine,",
                 "CAST(0 AS int) AS RestrictedLine,"),
             "       ISNULL(n.DocumentNo,N'') AS DocumentNo,",
@@ -1420,8 +1420,8 @@ Public NotInheritable Class VelratoCashFlowService
     ''' </summary>
     Private Shared Function ExecuteAccountingTable(ByVal connectionString As String, ByVal sql As String,
                                                    ByVal ParamArray parameters() As SqlParameter) As DataTable
-        If VelratoCapturedFinancialRead.IsActive Then
-            Return VelratoCapturedFinancialRead.Table(connectionString, sql, parameters, True)
+        If SilaCapturedFinancialRead.IsActive Then
+            Return SilaCapturedFinancialRead.Table(connectionString, sql, parameters, True)
         End If
         Dim result As New DataTable()
         Using connection As New SqlConnection(connectionString)
@@ -1441,8 +1441,8 @@ Public NotInheritable Class VelratoCashFlowService
 
     Private Shared Function ExecuteAccountingDecimal(ByVal connectionString As String, ByVal sql As String,
                                                      ByVal ParamArray parameters() As SqlParameter) As Decimal
-        If VelratoCapturedFinancialRead.IsActive Then
-            Return SafeDecimal(VelratoCapturedFinancialRead.Scalar(connectionString, sql, parameters, True))
+        If SilaCapturedFinancialRead.IsActive Then
+            Return SafeDecimal(SilaCapturedFinancialRead.Scalar(connectionString, sql, parameters, True))
         End If
         Using connection As New SqlConnection(connectionString)
             connection.Open()
@@ -1463,8 +1463,8 @@ Public NotInheritable Class VelratoCashFlowService
 
     Private Shared Function ExecuteTableWithConnection(ByVal connectionString As String, ByVal sql As String,
                                                        ByVal ParamArray parameters() As SqlParameter) As DataTable
-        If VelratoCapturedFinancialRead.IsActive Then
-            Return VelratoCapturedFinancialRead.Table(connectionString, sql, parameters, False)
+        If SilaCapturedFinancialRead.IsActive Then
+            Return SilaCapturedFinancialRead.Table(connectionString, sql, parameters, False)
         End If
         Dim result As New DataTable()
         ' The connection is not opened here; SqlDataAdapter.Fill opens and closes it.
@@ -1487,8 +1487,8 @@ Public NotInheritable Class VelratoCashFlowService
 
     Private Shared Function ExecuteDecimalWithConnection(ByVal connectionString As String, ByVal sql As String,
                                                          ByVal ParamArray parameters() As SqlParameter) As Decimal
-        If VelratoCapturedFinancialRead.IsActive Then
-            Return SafeDecimal(VelratoCapturedFinancialRead.Scalar(connectionString, sql, parameters, False))
+        If SilaCapturedFinancialRead.IsActive Then
+            Return SafeDecimal(SilaCapturedFinancialRead.Scalar(connectionString, sql, parameters, False))
         End If
         Using connection As New SqlConnection(connectionString)
             connection.Open()
@@ -1501,8 +1501,8 @@ Public NotInheritable Class VelratoCashFlowService
     End Function
 
     Private Shared Function GetConnectionString() As String
-        If VelratoCapturedFinancialRead.IsActive Then
-            Return VelratoCapturedFinancialRead.ResolveSource(Nothing)
+        If SilaCapturedFinancialRead.IsActive Then
+            Return SilaCapturedFinancialRead.ResolveSource(Nothing)
         End If
         If OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing Then
             Throw New Exception("اتصال قاعدة البيانات غير متاح.")

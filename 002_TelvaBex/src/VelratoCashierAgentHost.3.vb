@@ -81,9 +81,9 @@ Partial Friend NotInheritable Class VelratoCashierAgentHost
         If Not BoolOf(kitchen("groupTickets")) Then
             ' طلبية لكل بند (الافتراضي)
             For i As Integer = 0 To table.Rows.Count - 1
-                If VelratoTalabyaPrintPlanner.ShouldPrintTicket(printerNames(i)) Then
+                If SilaTalabyaPrintPlanner.ShouldPrintTicket(printerNames(i)) Then
                     Dim rpt = New RptTalabia()
-                    rpt.DataSource = VelratoTalabyaPrintPlanner.ExtractSingleLineTable(table, i)
+                    rpt.DataSource = SilaTalabyaPrintPlanner.ExtractSingleLineTable(table, i)
                     rpt.Parameters("FatoraNote").Value = note
                     rpt.Parameters("ItemName").Value = table.Rows(i)("ItemName").ToString()
                     rpt.Parameters("FatoraKmia").Value = table.Rows(i)("FatoraKmia").ToString()
@@ -103,7 +103,7 @@ Partial Friend NotInheritable Class VelratoCashierAgentHost
             Next
             For Each item1 As Tuple(Of Long, String) In kitchenPrinters
                 ' طلبية مجمعة لكل مطبخ
-                If VelratoTalabyaPrintPlanner.ShouldPrintTicket(item1.Item2) Then
+                If SilaTalabyaPrintPlanner.ShouldPrintTicket(item1.Item2) Then
                     ' Clone copies the schema, including the TalabyaID and FatoraNote columns
                     ' added above, but no rows.
                     Dim device As DataTable = table.Clone()
@@ -134,7 +134,7 @@ Partial Friend NotInheritable Class VelratoCashierAgentHost
             End If
         Next
         For Each barPrinter As String In barPrinters
-            If VelratoTalabyaPrintPlanner.ShouldPrintTicket(barPrinter) Then
+            If SilaTalabyaPrintPlanner.ShouldPrintTicket(barPrinter) Then
 
                 Dim device As DataTable = table.Clone()
                 For iSub As Integer = 0 To table.Rows.Count - 1

@@ -44,7 +44,7 @@ Public NotInheritable Class VelratoClientDiagnosticsReporter
                             clientVersion As String)
         Try
             ' العملية الصامتة لا ترسل تشخيصات.
-            If VelratoHeadlessCompanyHost.IsHeadless Then Return
+            If SilaHeadlessCompanyHost.IsHeadless Then Return
 
             SyncLock StartSync
                 If _started Then Return
@@ -62,7 +62,7 @@ Public NotInheritable Class VelratoClientDiagnosticsReporter
                 _identity = New ZaldaTorDeviceIdentity With {
                     .AppCode = appCode,
                     .ActivationCode = activationCode,
-                    .DeviceFingerprint = VelratoDeviceIdentity.AcceptedOr(legacyFingerprint),
+                    .DeviceFingerprint = SilaDeviceIdentity.AcceptedOr(legacyFingerprint),
                     .DeviceName = Environment.MachineName,
                     .ClientVersion = clientVersion
                 }

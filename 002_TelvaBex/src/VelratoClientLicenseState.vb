@@ -41,7 +41,7 @@ Public NotInheritable Class VelratoClientLicenseState
 
     Public ReadOnly Property AuthorityDecision As VelratoLicenseAuthorityDecision
         Get
-            Return VelratoLicenseAuthorityPolicy.Classify(ResultCode, DecisionClass, StopScope, DecisionUtc)
+            Return SilaLicenseAuthorityPolicy.Classify(ResultCode, DecisionClass, StopScope, DecisionUtc)
         End Get
     End Property
 
@@ -143,7 +143,7 @@ Public NotInheritable Class VelratoClientLicenseState
             lastServerUtc As DateTime,
             serverUtcWasSupplied As Boolean,
             decisionUtc As DateTime?) As Boolean
-        Return VelratoLicenseAuthorityPolicy.Classify(resultCode, decisionClass, stopScope, decisionUtc).Kind = LicenseRuntimeKind.Active AndAlso
+        Return SilaLicenseAuthorityPolicy.Classify(resultCode, decisionClass, stopScope, decisionUtc).Kind = LicenseRuntimeKind.Active AndAlso
             ParseLicenseKind(licenseKindText) <> LicenseKind.Unknown AndAlso
             String.Equals(licenseStatus, "Active", StringComparison.OrdinalIgnoreCase) AndAlso
             serverUtcWasSupplied AndAlso

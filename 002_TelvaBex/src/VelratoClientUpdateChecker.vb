@@ -36,7 +36,7 @@ Public NotInheritable Class VelratoClientUpdateChecker
     Public Shared Function CheckNow() As SilaClientUpdateOffer
         Try
             ' المنتجات غير سيلا لا تُفحص.
-            If Not VelratoUpdateProductPolicy.IsVelratoProduct() Then Return Nothing
+            If Not SilaUpdateProductPolicy.IsVelratoProduct() Then Return Nothing
 
             ' شرطان للفحص اليدوي: الحزمة الميدوية نشطة (رخصة سحابية) + نوع الاشتراك خدمي (SS / اشتراك).
             If Not IsEligibleSubscriptionLicense() Then
@@ -81,10 +81,10 @@ Public NotInheritable Class VelratoClientUpdateChecker
     Public Shared Function CheckPublicChannel() As SilaClientUpdateOffer
         Try
             Dim payload As Byte() = Nothing
-            If Not VelratoClientUpdateChannel.TryDownloadBytes(PublicManifestUrl, 8388608L, payload) Then Return Nothing
-            Dim manifest As VelratoClientUpdateManifest = Nothing
+            If Not SilaClientUpdateChannel.TryDownloadBytes(PublicManifestUrl, 8388608L, payload) Then Return Nothing
+            Dim manifest As SilaClientUpdateManifest = Nothing
             Dim reason As String = Nothing
-            If Not VelratoClientUpdateChannel.TryParseManifest(payload, manifest, reason) Then Return Nothing
+            If Not SilaClientUpdateChannel.TryParseManifest(payload, manifest, reason) Then Return Nothing
 
             Dim remoteVersion As Version = Nothing
             Dim currentVersion As Version = Nothing
@@ -127,11 +127,11 @@ Public NotInheritable Class VelratoClientUpdateChecker
         Try
             ' These returns happen before _started is set, so headless hosts and branch databases
             ' skip checking without blocking a later call.
-            If VelratoHeadlessCompanyHost.IsHeadless Then Return
+            If SilaHeadlessCompanyHost.IsHeadless Then Return
             If VelratoBranchMode.IsBranchDatabase Then Return
 
             ' المنتجات غير سيلا لا تُفحص.
-            If Not VelratoUpdateProductPolicy.IsVelratoProduct() Then Return
+            If Not SilaUpdateProductPolicy.IsVelratoProduct() Then Return
             ' شرط كامل: نسخة سحابية + اشتراك خدمي (Subscription/SS) + اشتراك غير منتهي.
             If Not IsEligibleSubscriptionLicense() Then Return
             SyncLock StartSync
@@ -292,7 +292,7 @@ Public NotInheritable Class VelratoClientUpdateChecker
                 Nothing,
                 CByte(1),
                 Nothing,
-                VelratoMainDeviceIdentity.MachineName)
+                SilaMainDeviceIdentity.MachineName)
         Catch
         End Try
     End Sub
@@ -315,7 +315,7 @@ Public NotInheritable Class VelratoClientUpdateChecker
         Return New ZaldaTorDeviceIdentity With {
             .AppCode = appCode,
             .ActivationCode = activationCode,
-            .DeviceFingerprint = VelratoDeviceIdentity.AcceptedOr(legacyFingerprint),
+            .DeviceFingerprint = SilaDeviceIdentity.AcceptedOr(legacyFingerprint),
             .DeviceName = Environment.MachineName,
             .ClientVersion = clientVersion
         }

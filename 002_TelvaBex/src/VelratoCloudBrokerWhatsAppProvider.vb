@@ -72,7 +72,7 @@ Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
         ' All expiry times are computed and compared using this clock. The default is UTC.
         If clock Is Nothing Then clock = Function() DateTime.UtcNow
         _transport = transport
-        _direct = New SilaWasenderWhatsAppProvider(httpClient, New VelratoWhatsAppNoAccountTokenSource(), sessionBaseUri)
+        _direct = New SilaWasenderWhatsAppProvider(httpClient, New SilaWhatsAppNoAccountTokenSource(), sessionBaseUri)
         _phoneLookup = phoneLookup
         _clock = clock
         _cooldownStore = cooldownStore
@@ -507,12 +507,12 @@ Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
     Private Shared Function ReadLogPage(data As JObject) As SilaWhatsAppSessionLogPage
         Dim items = TryCast(data("items"), JArray)
         If items Is Nothing Then Throw ResponseInvalid()
-        Dim entries As New List(Of VelratoWhatsAppSessionLogEntry)()
+        Dim entries As New List(Of SilaWhatsAppSessionLogEntry)()
         For Each item In items
             Dim entry = TryCast(item, JObject)
             ' One malformed item rejects the whole page.
             If entry Is Nothing Then Throw ResponseInvalid()
-            entries.Add(New VelratoWhatsAppSessionLogEntry With {
+            entries.Add(New SilaWhatsAppSessionLogEntry With {
                 .Id = GetRequiredInt64(entry, "id"),
                 .WhatsAppSessionId = GetRequiredInt64(entry, "whatsAppSessionId"),
                 .EventType = If(GetString(entry, "eventType"), String.Empty),
@@ -788,7 +788,7 @@ Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
         If _transport Is Nothing Then Throw Failure("WA_BROKER_NOT_AVAILABLE", Nothing)
         Dim serialized As String = Nothing
         If payload IsNot Nothing Then serialized = payload.ToString(Newtonsoft.Json.Formatting.None)
-        Dim answer As VelratoCloudBrokerAnswer = Nothing
+        Dim answer As SilaCloudBrokerAnswer = Nothing
         Try
             answer = Await _transport.SendAsync(method, RoutePrefix & relativeRoute, serialized, cancellationToken).ConfigureAwait(False)
         Catch ex As OperationCanceledException When cancellationToken.IsCancellationRequested

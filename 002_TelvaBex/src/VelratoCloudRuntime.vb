@@ -41,7 +41,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
     ''' codes leave the existing authority in place.
     ''' </summary>
     Public Shared Function IsConfirmedDenial(failure As Exception) As Boolean
-        Dim request = TryCast(failure, VelratoCloudRequestException)
+        Dim request = TryCast(failure, SilaCloudRequestException)
         Return request IsNot Nothing AndAlso
             (request.StatusCode = 401 OrElse request.StatusCode = 403)
     End Function
@@ -104,7 +104,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
             If company Is Nothing OrElse Not BranchCompanyDenied(company, authorityUtc) Then
                 Continue For
             End If
-            VelratoBranchStartupIdentity.ObserveCloudDenial(
+            SilaBranchStartupIdentity.ObserveCloudDenial(
                 profile.TenantId, company.DatabaseName, company.BusinessId, authorityUtc)
         Next
     End Sub
@@ -160,7 +160,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
 
     Public Shared ReadOnly Property SupportsOnline As Boolean
         Get
-            Return VelratoCloudPolicy.SupportsOnline(
+            Return SilaCloudPolicy.SupportsOnline(
                 Convert.ToString(TelvaBexModule.SystemTypeName),
                 My.Settings.ApplicationName_,
                 My.Settings.Company_db)
@@ -200,7 +200,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
             Dim hasSavedServer = Not String.IsNullOrWhiteSpace(My.Settings.server_name) OrElse
                 File.Exists(Path.Combine(Application.StartupPath, "ConnectionSetting.txt"))
             If _binding Is Nothing Then _binding = New VelratoCloudBinding With {
-                .Mode = VelratoCloudPolicy.ResolveMode(Nothing, hasSavedServer)}
+                .Mode = SilaCloudPolicy.ResolveMode(Nothing, hasSavedServer)}
         Catch ex As Exception
             ' When the store cannot be read, the mode defaults to Online, regardless of saved
             ' local settings.
@@ -271,7 +271,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
             Dim data = JsonConvert.DeserializeObject(
                 Of Dictionary(Of String, String))(File.ReadAllText(txt))
             If data Is Nothing OrElse Not data.ContainsKey("ServiceUrl") Then Return ""
-            Return VelratoCloudPolicy.ServiceUri(data("ServiceUrl")).AbsoluteUri
+            Return SilaCloudPolicy.ServiceUri(data("ServiceUrl")).AbsoluteUri
         End Get
     End Property
 
@@ -329,7 +329,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
                         "هذا الجهاز غير مفعّل لهذه الشركة أو انتهت مهلة التحقق. اضغط «التفعيل» ثم أعد فتح الشركة.")
             ' Credentials come from the device access grant, not from the tenant profile, when
             ' scoped access is in use.
-            Return VelratoDocumentClassificationRuntime.ForConnection(VelratoCloudPolicy.ConnectionString(
+            Return VelratoDocumentClassificationRuntime.ForConnection(SilaCloudPolicy.ConnectionString(
                 New SilaCloudProfile With {
                     .TenantId = _deviceAccess.TenantId,
                     .SqlServer = _deviceAccess.SqlServer,
@@ -339,7 +339,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
                 database))
         End If
         Return VelratoDocumentClassificationRuntime.ForConnection(
-            VelratoCloudPolicy.ConnectionString(Profile, database))
+            SilaCloudPolicy.ConnectionString(Profile, database))
     End Function
 
     Public Shared Sub SelectCompany(database As String)
@@ -364,7 +364,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
         Initialize()
         cancellation.ThrowIfCancellationRequested()
         ' The administrator password is required only once a device token exists.
-        If IsBound AndAlso Not VelratoCloudPolicy.IsConnectionAdministrator(administratorPassword) _
+        If IsBound AndAlso Not SilaCloudPolicy.IsConnectionAdministrator(administratorPassword) _
             Then Throw New UnauthorizedAccessException("كلمة المرور غير صحيحة.")
         CommitConnectionMode(SilaConnectionMode.Local)
         Return Task.CompletedTask
@@ -455,7 +455,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
 
     Private Shared Sub RequireCloudReply(reply As CloudHttpReply)
         If reply.Status < 200 OrElse reply.Status >= 300 _
-            Then Throw New VelratoCloudRequestException(
+            Then Throw New SilaCloudRequestException(
                 reply.Status, CloudRequestError(reply.Status, reply.Content), CloudErrorCode(reply.Content))
     End Sub
 

@@ -58,7 +58,7 @@ Public NotInheritable Class VelratoConnectionSettings
         ' Reads My.Settings directly, not the routed properties, so an active local copy or
         ' the cloud profile never changes the base server or login used here.
         If String.IsNullOrWhiteSpace(database) Then Throw New ArgumentException("database")
-        Dim startup As New VelratoStartupConnectionProfile(
+        Dim startup As New SilaStartupConnectionProfile(
             My.Settings.server_name,
             My.Settings.name_sa,
             My.Settings.pas_sa,
@@ -67,10 +67,10 @@ Public NotInheritable Class VelratoConnectionSettings
         ' Parsing through the builder lets the timeout be replaced without editing the string
         ' by hand, and an unparsable result throws here.
         Dim overlay As New System.Data.SqlClient.SqlConnectionStringBuilder(
-            VelratoStartupConnectionDefaults.BuildCompanyConnectionString(startup, database, VelratoBranchFallback.OnlineAccessPort))
+            SilaStartupConnectionDefaults.BuildCompanyConnectionString(startup, database, SilaBranchFallback.OnlineAccessPort))
         ' Clamped to at least one second. For example, 0 or -5 becomes 1, and 30 stays 30.
         overlay.ConnectTimeout = Math.Max(1, timeoutSeconds)
-        Return VelratoCompanyLinkState.SessionConnectionString(overlay.ConnectionString, database)
+        Return SilaCompanyLinkState.SessionConnectionString(overlay.ConnectionString, database)
     End Function
 
     ' ==========================================================

@@ -173,7 +173,7 @@ Friend NotInheritable Class VelratoDeviceIdentityStore
             ' The fallback is SHA-256 over a fixed prefix plus the trimmed, upper-cased machine
             ' GUID. It gives 64 hex characters, is never stored, and is the same on every call for
             ' the same GUID. A blank GUID throws instead.
-            Dim stableIdentity = If(machineGuid, VelratoDeviceIdentity.ReadMachineGuid())
+            Dim stableIdentity = If(machineGuid, SilaDeviceIdentity.ReadMachineGuid())
             If String.IsNullOrWhiteSpace(stableIdentity) Then
                 Throw New IOException("Stable Windows identity unavailable.")
             End If

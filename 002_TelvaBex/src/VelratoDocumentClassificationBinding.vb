@@ -21,9 +21,9 @@ Public NotInheritable Class VelratoDocumentClassificationBinding
         Dim apply As Action =
             Sub()
                 If owner.IsDisposed OrElse editor.IsDisposed Then Exit Sub
-                Dim labeled As Boolean = VelratoDocumentClassification.LabelEnabled()
+                Dim labeled As Boolean = SilaDocumentClassification.LabelEnabled()
                 ' With labelling off, the picker gets Normal as its ceiling and is never editable.
-                editor.ApplyAccess(labeled, If(labeled, VelratoDocumentClassification.CurrentClearance(), SilaDocumentClassificationLevel.Normal), labeled AndAlso canEdit.Invoke())
+                editor.ApplyAccess(labeled, If(labeled, SilaDocumentClassification.CurrentClearance(), SilaDocumentClassificationLevel.Normal), labeled AndAlso canEdit.Invoke())
             End Sub
 
         ' Every watched control re-applies the access when it changes.
@@ -57,7 +57,7 @@ Public NotInheritable Class VelratoDocumentClassificationBinding
         Dim denied As Boolean
         Dim enforceAccess As Action =
             Sub()
-                If Not denied AndAlso Not owner.IsDisposed AndAlso Not editor.IsDisposed AndAlso VelratoDocumentClassification.LabelEnabled() AndAlso editor.Level > VelratoDocumentClassification.CurrentClearance() Then
+                If Not denied AndAlso Not owner.IsDisposed AndAlso Not editor.IsDisposed AndAlso SilaDocumentClassification.LabelEnabled() AndAlso editor.Level > SilaDocumentClassification.CurrentClearance() Then
                     denied = True
                     Try
                         ' A failure here only leaves the form visible until the message closes it.
@@ -129,8 +129,8 @@ Public NotInheritable Class VelratoDocumentClassificationBinding
                 If custom <> "" Then Return custom
                 ' A new document skips the rights and branch checks.
                 If doc IsNot Nothing AndAlso Not doc.IsNew Then
-                    If Not VelratoDocumentClassificationChange.CanChange() Then Return "لا تملك صلاحية تغيير درجة السرية."
-                    Dim branchReason As String = VelratoDocumentClassificationChange.BranchReadOnlyReason(doc)
+                    If Not SilaDocumentClassificationChange.CanChange() Then Return "لا تملك صلاحية تغيير درجة السرية."
+                    Dim branchReason As String = SilaDocumentClassificationChange.BranchReadOnlyReason(doc)
                     If branchReason <> "" Then Return branchReason
                 End If
                 Return ""
@@ -139,8 +139,8 @@ Public NotInheritable Class VelratoDocumentClassificationBinding
         Dim apply As Action =
             Sub()
                 If owner.IsDisposed OrElse editor.IsDisposed Then Exit Sub
-                Dim labeled As Boolean = VelratoDocumentClassification.LabelEnabled()
-                Dim current As SilaDocumentClassificationLevel = If(labeled, VelratoDocumentClassification.CurrentClearance(), SilaDocumentClassificationLevel.Normal)
+                Dim labeled As Boolean = SilaDocumentClassification.LabelEnabled()
+                Dim current As SilaDocumentClassificationLevel = If(labeled, SilaDocumentClassification.CurrentClearance(), SilaDocumentClassificationLevel.Normal)
                 Dim doc As VelratoDocumentClassificationIdentity = liveIdentity()
                 Dim why As String = If(labeled, reason(doc), "")
                 ' Editing is allowed only with labelling on and no reason to lock; the reason is
@@ -168,7 +168,7 @@ Public NotInheritable Class VelratoDocumentClassificationBinding
                 End If
                 ' The write happens before the row comparison, so a level picked on a row that has
                 ' since been left is still stored on that row.
-                Dim result As VelratoDocumentClassificationChangeResult = VelratoDocumentClassificationChange.SetDocumentLevel(stored, level)
+                Dim result As VelratoDocumentClassificationChangeResult = SilaDocumentClassificationChange.SetDocumentLevel(stored, level)
                 If Not sameRow Then
                     ' The stored row is no longer the selected one: the result belongs to it,
                     ' and this picker must not receive the change.
@@ -216,11 +216,11 @@ Public NotInheritable Class VelratoDocumentClassificationBinding
                     If current IsNot Nothing AndAlso Not current.IsNew Then
                         ' A level the user is still picking is not overwritten by the stored one.
                         If wasNew AndAlso Not editor.HasPendingCommit Then
-                            Dim storedLevel As SilaDocumentClassificationLevel = VelratoDocumentClassificationChange.ReadStoredLevel(current)
+                            Dim storedLevel As SilaDocumentClassificationLevel = SilaDocumentClassificationChange.ReadStoredLevel(current)
                             ' The display is only ever raised here, never lowered.
                             If storedLevel > editor.Level Then
                                 editor.Level = storedLevel
-                                editor.ShowNote("صار المستند: " & VelratoDocumentClassification.Caption(storedLevel) & " (حساب سري أو مستند مصدر سري).")
+                                editor.ShowNote("صار المستند: " & SilaDocumentClassification.Caption(storedLevel) & " (حساب سري أو مستند مصدر سري).")
                             End If
                         End If
                     End If
@@ -286,7 +286,7 @@ Public NotInheritable Class VelratoDocumentClassificationBinding
             Sub()
                 ' A level that is still pending is not yet the document's stored level, so it does
                 ' not trigger the denial.
-                If Not denied AndAlso Not owner.IsDisposed AndAlso Not editor.IsDisposed AndAlso VelratoDocumentClassification.LabelEnabled() AndAlso Not editor.HasPendingCommit AndAlso editor.Level > VelratoDocumentClassification.CurrentClearance() Then
+                If Not denied AndAlso Not owner.IsDisposed AndAlso Not editor.IsDisposed AndAlso SilaDocumentClassification.LabelEnabled() AndAlso Not editor.HasPendingCommit AndAlso editor.Level > SilaDocumentClassification.CurrentClearance() Then
                     denied = True
                     Try
                         owner.Opacity = 0

@@ -40,11 +40,11 @@ Public Class VelratoDocumentClassificationEditor
     Public Property Level As SilaDocumentClassificationLevel
         Get
             ' No selection (-1) reads as level 0.
-            Return VelratoDocumentClassification.Parse(Math.Max(0, DocumentClassification.SelectedIndex))
+            Return SilaDocumentClassification.Parse(Math.Max(0, DocumentClassification.SelectedIndex))
         End Get
         Set(ByVal value As SilaDocumentClassificationLevel)
             ' The parsed result is discarded; this runs before any state changes.
-            VelratoDocumentClassification.Parse(CInt(CByte(value)))
+            SilaDocumentClassification.Parse(CInt(CByte(value)))
             ' A pending choice is handed out for writing before it is overwritten. Handlers still
             ' see it in Level and PendingLevel, because the index has not changed yet.
             If pending Then
@@ -114,7 +114,7 @@ Public Class VelratoDocumentClassificationEditor
     ''' <summary>ومع نص يفسِّر في النصيحة سبب تعذّر التغيير.</summary>
     Public Sub ApplyAccess(ByVal enabled As Boolean, ByVal maximum As SilaDocumentClassificationLevel, ByVal canEdit As Boolean,
                            ByVal readOnlyReason As String)
-        VelratoDocumentClassification.Parse(CInt(CByte(maximum)))
+        SilaDocumentClassification.Parse(CInt(CByte(maximum)))
         clearance = maximum
         applied = True
         enabledByLabel = enabled
@@ -187,7 +187,7 @@ Public Class VelratoDocumentClassificationEditor
         ' Steps up and wraps back to 0 past the clearance. With clearance 2: 0→1→2→0. With
         ' clearance 1: 0→1→0. A level above the clearance also wraps: 2 with clearance 1 gives
         ' (2+1) mod 2 = 1.
-        Return VelratoDocumentClassification.Parse((CByte(current) + 1) Mod (top + 1))
+        Return SilaDocumentClassification.Parse((CByte(current) + 1) Mod (top + 1))
     End Function
 
     ''' <summary>يختار الدرجة كما يفعل النقر أو القائمة، ويُؤكَّد الاختيار
@@ -218,8 +218,8 @@ Public Class VelratoDocumentClassificationEditor
         Dim popup As New DevExpress.Utils.Menu.DXPopupMenu(CType(Nothing, DevExpress.Utils.DPI.ScaleHelper))
         ' Fixed at three levels, matching the three combo items and icons.
         For idx As Integer = 0 To 2
-            Dim level As SilaDocumentClassificationLevel = VelratoDocumentClassification.Parse(idx)
-            Dim item As DevExpress.Utils.Menu.DXMenuCheckItem = New DevExpress.Utils.Menu.DXMenuCheckItem(VelratoDocumentClassification.Caption(level))
+            Dim level As SilaDocumentClassificationLevel = SilaDocumentClassification.Parse(idx)
+            Dim item As DevExpress.Utils.Menu.DXMenuCheckItem = New DevExpress.Utils.Menu.DXMenuCheckItem(SilaDocumentClassification.Caption(level))
             item.Checked = (level = Me.Level)
             ' level is declared inside the loop, so each item's handler keeps its own level.
             AddHandler item.Click, Sub() ChooseByUser(level)
@@ -291,7 +291,7 @@ Public Class VelratoDocumentClassificationEditor
         Dim level As SilaDocumentClassificationLevel = Me.Level
         Dim idx As Integer = CByte(level)
         If ClassificationIcons.Count > idx Then LevelButton.ImageOptions.SvgImage = ClassificationIcons(idx)
-        Dim caption As String = "درجة السرية: " & VelratoDocumentClassification.Caption(level)
+        Dim caption As String = "درجة السرية: " & SilaDocumentClassification.Caption(level)
         If editable Then caption &= " — اضغط للتغيير، أو بالزر الأيمن للاختيار"
         LevelButton.ToolTip = caption
         LevelButton.AccessibleName = caption

@@ -22,7 +22,7 @@ Friend NotInheritable Class VelratoDocumentClassificationFamilies
     ''' The wire value of the picker is any value; this turns it into the level.
     ''' </summary>
     Friend Shared Function ToLevel(ByVal value As Object) As SilaDocumentClassificationLevel
-        Return VelratoDocumentClassification.Parse(value)
+        Return SilaDocumentClassification.Parse(value)
     End Function
 
     ''' <summary>
@@ -36,7 +36,7 @@ Friend NotInheritable Class VelratoDocumentClassificationFamilies
         ' rather than a missing permission.
         If level < 0 OrElse level > 2 Then Return "تصنيف المستند غير صالح. أعد تحميله."
         ' The sentinel has already returned above, so -1 is never compared with the clearance.
-        If level > CInt(VelratoDocumentClassification.CurrentClearance()) Then Return "لا تملك صلاحية اختيار هذه السرية للمستند."
+        If level > CInt(SilaDocumentClassification.CurrentClearance()) Then Return "لا تملك صلاحية اختيار هذه السرية للمستند."
         Return ""
     End Function
 
@@ -49,7 +49,7 @@ Friend NotInheritable Class VelratoDocumentClassificationFamilies
         If level = VelratoDocumentClassificationFamilies.NotSet Then Return ""
         ' The level goes through Parse and is written with invariant digits, so the statement
         ' never carries culture-specific digits or separators.
-        Dim value As String = CInt(VelratoDocumentClassification.Parse(level)).ToString(CultureInfo.InvariantCulture)
+        Dim value As String = CInt(SilaDocumentClassification.Parse(level)).ToString(CultureInfo.InvariantCulture)
         Dim check As String = "IF COL_LENGTH(N'dbo." & table & "',N'DocumentClassification') IS NULL "
         ' EXEC defers compiling the UPDATE. A direct UPDATE naming a missing column would fail the
         ' whole batch before the IF could skip it.
@@ -82,8 +82,8 @@ Friend NotInheritable Class VelratoDocumentClassificationFamilies
         ' This covers both the sentinel and 0, since raising a row to 0 could never change it.
         If level <= 0 Then Return ""
         Return "IF COL_LENGTH(N'dbo.TblQaidNo',N'DocumentClassification') IS NULL THROW 51000,N'VELRATO_CLASSIFICATION_COLUMN_MISSING',1; " &
-               "EXEC(N'UPDATE dbo.TblQaidNo SET DocumentClassification=" & CInt(VelratoDocumentClassification.Parse(level)).ToString(CultureInfo.InvariantCulture) & " WHERE QaidID=" & journalId.ToString(CultureInfo.InvariantCulture) & " " &
-               "AND ISNULL(DocumentClassification,0)<" & CInt(VelratoDocumentClassification.Parse(level)).ToString(CultureInfo.InvariantCulture) & "');"
+               "EXEC(N'UPDATE dbo.TblQaidNo SET DocumentClassification=" & CInt(SilaDocumentClassification.Parse(level)).ToString(CultureInfo.InvariantCulture) & " WHERE QaidID=" & journalId.ToString(CultureInfo.InvariantCulture) & " " &
+               "AND ISNULL(DocumentClassification,0)<" & CInt(SilaDocumentClassification.Parse(level)).ToString(CultureInfo.InvariantCulture) & "');"
     End Function
 
     ''' <summary>
@@ -99,7 +99,7 @@ Friend NotInheritable Class VelratoDocumentClassificationFamilies
             Return SilaDocumentClassificationLevel.Normal
         Dim raw As String = Convert.ToString(TelvaBexModule.OBJ.GetValue("SELECT TOP(1) ISNULL(DocumentClassification,0) AS Level FROM dbo." & table & " WHERE " & keyColumn & "=" & keyValue.ToString(CultureInfo.InvariantCulture), "Level"), CultureInfo.InvariantCulture)
         ' An empty result means no row was found, which reads as 0.
-        Return VelratoDocumentClassification.Parse(If(String.IsNullOrWhiteSpace(raw), "0", raw))
+        Return SilaDocumentClassification.Parse(If(String.IsNullOrWhiteSpace(raw), "0", raw))
     End Function
 
 End Class

@@ -30,36 +30,36 @@ Friend NotInheritable Class VelratoDocumentClassificationRuntime
     ''' </summary>
     Friend Shared Sub StartAuthenticated()
         StopCurrent()
-        If Not VelratoDocumentClassification.LabelEnabled() OrElse VelratoDocumentClassification.CurrentClearance() = SilaDocumentClassificationLevel.TopSecret OrElse TelvaBexModule.OBJ Is Nothing OrElse TelvaBexModule.OBJ.SQLconn Is Nothing Then Return
+        If Not SilaDocumentClassification.LabelEnabled() OrElse SilaDocumentClassification.CurrentClearance() = SilaDocumentClassificationLevel.TopSecret OrElse TelvaBexModule.OBJ Is Nothing OrElse TelvaBexModule.OBJ.SQLconn Is Nothing Then Return
 
         Dim source = TelvaBexModule.OBJ.SQLconn.ConnectionString
         Dim actor = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         Dim bound As String
         Try
-            Using probe As New SqlClient.SqlConnection(VelratoDocumentClassificationEngine.UnboundSource(source))
+            Using probe As New SqlClient.SqlConnection(SilaDocumentClassificationEngine.UnboundSource(source))
                 probe.Open()
-                If Not VelratoDocumentClassificationEngine.IsEngaged(probe, Nothing) Then
+                If Not SilaDocumentClassificationEngine.IsEngaged(probe, Nothing) Then
                     ' If the engine is off and the user is not withheld, there is no binding and
                     ' no timer.
-                    If Not VelratoDocumentClassificationEngine.UserIsWithheld(probe, actor) Then Return
+                    If Not SilaDocumentClassificationEngine.UserIsWithheld(probe, actor) Then Return
                     probe.Close()
-                    Dim engageError = VelratoDocumentClassificationEngine.TryEngage(source)
-                    If engageError IsNot Nothing Then Throw New VelratoClassificationAccessException(engageError)
+                    Dim engageError = SilaDocumentClassificationEngine.TryEngage(source)
+                    If engageError IsNot Nothing Then Throw New SilaClassificationAccessException(engageError)
                 End If
             End Using
-            VelratoDocumentClassificationSchema.EnsureInstalled(source)
-            bound = VelratoDocumentClassificationSession.BindCurrent(source)
-        Catch ex As VelratoClassificationAccessException
+            SilaDocumentClassificationSchema.EnsureInstalled(source)
+            bound = SilaDocumentClassificationSession.BindCurrent(source)
+        Catch ex As SilaClassificationAccessException
             Throw
         Catch ex As Exception
             VelratoFailureDiagnostics.Capture(ex, "DocumentPrivacy.SignIn", "", Nothing)
-            Throw New VelratoClassificationAccessException("تعذر تجهيز حماية المستندات السرية الآن. أعد المحاولة بعد قليل.")
+            Throw New SilaClassificationAccessException("تعذر تجهيز حماية المستندات السرية الآن. أعد المحاولة بعد قليل.")
         End Try
         ' If the user changed during setup, the new binding is revoked, so it is never stored for
         ' the wrong user.
         If actor <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() Then
-            VelratoDocumentClassificationSession.Revoke(bound)
-            Throw New VelratoClassificationAccessException("تغير المستخدم أثناء تسجيل الدخول. سجّل الدخول من جديد.")
+            SilaDocumentClassificationSession.Revoke(bound)
+            Throw New SilaClassificationAccessException("تغير المستخدم أثناء تسجيل الدخول. سجّل الدخول من جديد.")
         End If
 
         SyncLock Gate
@@ -127,16 +127,16 @@ Friend NotInheritable Class VelratoDocumentClassificationRuntime
                 End If
                 ' When the company link is lost, revocation runs in the background so the caller
                 ' doesn't wait. Its errors are logged.
-                If VelratoCompanyLinkState.IsLost Then
+                If SilaCompanyLinkState.IsLost Then
                     Threading.Tasks.Task.Run(Sub()
                                                  Try
-                                                     VelratoDocumentClassificationSession.Revoke(bound)
+                                                     SilaDocumentClassificationSession.Revoke(bound)
                                                  Catch ex As Exception
                                                      VelratoFailureDiagnostics.Capture(ex, "DocumentPrivacy.SessionEnd", "", Nothing)
                                                  End Try
                                              End Sub)
                 Else
-                    VelratoDocumentClassificationSession.Revoke(bound)
+                    SilaDocumentClassificationSession.Revoke(bound)
                 End If
             Catch ex As Exception
                 VelratoFailureDiagnostics.Capture(ex, "DocumentPrivacy.SessionEnd", "", Nothing)
@@ -174,13 +174,13 @@ Friend NotInheritable Class VelratoDocumentClassificationRuntime
         If bound Is Nothing Then Return
         _refreshing = True
         Try
-            Dim changed = Await Threading.Tasks.Task.Run(Function() VelratoDocumentClassificationSession.NeedsRefresh(bound))
+            Dim changed = Await Threading.Tasks.Task.Run(Function() SilaDocumentClassificationSession.NeedsRefresh(bound))
             ' The binding may have been stopped or replaced during the await, so a stale result is
             ' dropped.
             If Not IsCurrentBinding(bound, generation) OrElse Not changed Then Return
             RaiseEvent AccessInvalidated(Nothing, EventArgs.Empty)
             VelratoReadOnlyDataLoader.ClearSessionCache()
-            Dim refreshed = Await Threading.Tasks.Task.Run(Function() VelratoDocumentClassificationSession.BindCurrent(bound))
+            Dim refreshed = Await Threading.Tasks.Task.Run(Function() SilaDocumentClassificationSession.BindCurrent(bound))
             If Not IsCurrentBinding(bound, generation) Then Return
             ' Rebinding must yield the same string. Otherwise the catch raises AccessInvalidated
             ' while the binding is still current, and logs the error.

@@ -149,9 +149,9 @@ Public NotInheritable Class VelratoDocumentNumbering
         End If
 
         ' Branch-numbering mode: the branch allocates the number.
-        Dim branchId = VelratoBranchNumbering.BranchIdOf(connection)
+        Dim branchId = SilaBranchNumbering.BranchIdOf(connection)
         If branchId > 0 Then
-            Return VelratoBranchNumbering.AllocateForSheet(connection, transaction, branchId, sheetId, documentDate)
+            Return SilaBranchNumbering.AllocateForSheet(connection, transaction, branchId, sheetId, documentDate)
         End If
 
         Using command As New SqlClient.SqlCommand(AllocateSql, connection, transaction)
@@ -164,7 +164,7 @@ Public NotInheritable Class VelratoDocumentNumbering
                 ' Column 5 exists only when the LoanTo column does. A non-null value there is
                 ' the loan row, not an allocated number, so the counter was not moved.
                 If reader.FieldCount > 5 AndAlso Not reader.IsDBNull(5) Then
-                    Throw New VelratoBookOnLoanException(sheetId, Convert.ToString(reader.GetValue(5), CultureInfo.InvariantCulture))
+                    Throw New SilaBookOnLoanException(sheetId, Convert.ToString(reader.GetValue(5), CultureInfo.InvariantCulture))
                 End If
                 Dim prefix = If(reader.IsDBNull(0), "", Convert.ToString(reader.GetValue(0), CultureInfo.InvariantCulture))
                 If String.IsNullOrWhiteSpace(prefix) Then Return Nothing
@@ -201,7 +201,7 @@ Public NotInheritable Class VelratoDocumentNumbering
         Dim allocated = TryAllocate(CurrentConnectionString(), sheetId, documentDate)
         ' A branch marker in the classic number is replaced by the serial after the newest
         ' real number.
-        If allocated Is Nothing AndAlso VelratoBranchNumbering.IsMarked(classicNumber) Then
+        If allocated Is Nothing AndAlso SilaBranchNumbering.IsMarked(classicNumber) Then
             Return SilaTreeNumbering.GetNextSerial(LastSkippingMarked(sheetId, classicNumber))
         End If
         Return If(allocated, classicNumber)
@@ -217,7 +217,7 @@ Public NotInheritable Class VelratoDocumentNumbering
             Return TakeCarried(connection, transaction, sheetId)
         End If
         Dim counter = TryAllocate(connection, transaction, sheetId, documentDate)
-        If counter Is Nothing AndAlso VelratoBranchNumbering.IsMarked(classicNumber) Then
+        If counter Is Nothing AndAlso SilaBranchNumbering.IsMarked(classicNumber) Then
             Return SilaTreeNumbering.GetNextSerial(LastSkippingMarked(connection, transaction, sheetId, classicNumber, 0))
         End If
         Return If(counter, classicNumber)
@@ -270,7 +270,7 @@ Public NotInheritable Class VelratoDocumentNumbering
         ' Moves the counter past the taken number so a later allocation does not hand it out
         ' again.
         MoveCounterPast(connection, transaction, sheetId, number)
-        VelratoBranchNumbering.NoteArrived(connection, transaction, sheetId, "", number)
+        SilaBranchNumbering.NoteArrived(connection, transaction, sheetId, "", number)
         Return number
     End Function
 
@@ -281,7 +281,7 @@ Public NotInheritable Class VelratoDocumentNumbering
         ' Only moves the counter forward, and only for a number in this book's own format.
         ' Branch markers, numbers with another prefix, and tails that fail to parse leave the
         ' counter as it is.
-        If VelratoBranchNumbering.IsMarked(documentNo) Then Return
+        If SilaBranchNumbering.IsMarked(documentNo) Then Return
         Dim settings = ReadSettings(connection, transaction, sheetId)
         If Not settings.Enabled Then Return
 
@@ -361,7 +361,7 @@ Public NotInheritable Class VelratoDocumentNumbering
                                        sheetId As Long, lastNumber As String,
                                        Optional exceptDocumentId As Long = 0) As String
         ' The 300-row query runs only for a branch marker.
-        If Not VelratoBranchNumbering.IsMarked(lastNumber) Then Return lastNumber
+        If Not SilaBranchNumbering.IsMarked(lastNumber) Then Return lastNumber
         Using command As New SqlClient.SqlCommand(RecentNumbersSql, connection, transaction)
             command.Parameters.Add("@s", SqlDbType.BigInt).Value = sheetId
             command.Parameters.Add("@x", SqlDbType.BigInt).Value = exceptDocumentId
@@ -369,7 +369,7 @@ Public NotInheritable Class VelratoDocumentNumbering
                 Do While reader.Read()
                     If reader.IsDBNull(0) Then Continue Do
                     Dim number = Convert.ToString(reader.GetValue(0), CultureInfo.InvariantCulture).Trim()
-                    If number <> "" AndAlso Not VelratoBranchNumbering.IsMarked(number) Then Return number
+                    If number <> "" AndAlso Not SilaBranchNumbering.IsMarked(number) Then Return number
                 Loop
             End Using
         End Using
@@ -379,7 +379,7 @@ Public NotInheritable Class VelratoDocumentNumbering
 
     ''' <summary>The same with its own connection; empty when there is no connection.</summary>
     Public Shared Function LastSkippingMarked(sheetId As Long, lastNumber As String) As String
-        If Not VelratoBranchNumbering.IsMarked(lastNumber) Then Return lastNumber
+        If Not SilaBranchNumbering.IsMarked(lastNumber) Then Return lastNumber
         Dim connectionString = CurrentConnectionString()
         If String.IsNullOrWhiteSpace(connectionString) OrElse sheetId <= 0 Then Return ""
         Using connection As New SqlClient.SqlConnection(connectionString)
@@ -403,7 +403,7 @@ Public NotInheritable Class VelratoDocumentNumbering
                 Dim value = command.ExecuteScalar()
                 Dim last As String = If(value Is Nothing OrElse IsDBNull(value), "",
                                         Convert.ToString(value, CultureInfo.InvariantCulture))
-                If VelratoBranchNumbering.IsMarked(last) Then last = LastSkippingMarked(connection, transaction, sheetId, last, documentId)
+                If SilaBranchNumbering.IsMarked(last) Then last = LastSkippingMarked(connection, transaction, sheetId, last, documentId)
                 first = SilaTreeNumbering.GetNextSerial(last)
             End Using
             ' With no earlier number to follow, the classic serial starts at "1".
@@ -433,7 +433,7 @@ Public NotInheritable Class VelratoDocumentNumbering
         ' At most 16 exceptions of the chain are inspected.
         Dim current As Exception = failure, guard As Integer = 0
         Do While current IsNot Nothing AndAlso guard <= 15
-            If TypeOf current Is VelratoBookOnLoanException Then Return current.Message
+            If TypeOf current Is SilaBookOnLoanException Then Return current.Message
             current = current.InnerException
             guard += 1
         Loop
@@ -658,7 +658,7 @@ Public NotInheritable Class VelratoDocumentNumbering
             Using reader As SqlClient.SqlDataReader = command.ExecuteReader()
                 Do While reader.Read()
                     Dim number = Convert.ToString(reader.GetValue(0), CultureInfo.InvariantCulture)
-                    If VelratoBranchNumbering.IsMarked(number) Then Continue Do
+                    If SilaBranchNumbering.IsMarked(number) Then Continue Do
                     Dim tail = LastDigitsPattern.Match(If(number, ""))
                     Dim value As Long
                     ' This takes the largest trailing number, not the newest one. Example:

@@ -36,11 +36,11 @@ Public NotInheritable Class VelratoDocumentStateAction
     End Function
 
     Public Shared Function DocumentLockKey(documentType As Long, lockAction As String) As String
-        Return VelratoPermissionCatalog.DocumentPermissionKey(documentType, lockAction)
+        Return SilaPermissionCatalog.DocumentPermissionKey(documentType, lockAction)
     End Function
 
     Public Shared Function ReceiptLockKey(documentType As Long, lockAction As String) As String
-        Return VelratoPermissionCatalog.ReceiptPermissionKey(documentType, lockAction)
+        Return SilaPermissionCatalog.ReceiptPermissionKey(documentType, lockAction)
     End Function
 
     ''' <summary>The denial message matching the action that was attempted on a document.</summary>

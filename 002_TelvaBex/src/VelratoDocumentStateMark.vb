@@ -107,7 +107,7 @@ Public NotInheritable Class VelratoDocumentStateMark
         End If
         If carrier = "محذوف" OrElse carrier = "مقفل" OrElse carrier = "مرحل ومقفل" Then Return carrier
         ' No locking carrier exists: use the generic pending-grid fallback.
-        Return If(VelratoPendingDocumentWatermark.IsPending(TryCast(info.Target, GridControl)), "معلق", carrier)
+        Return If(SilaPendingDocumentWatermark.IsPending(TryCast(info.Target, GridControl)), "معلق", carrier)
     End Function
 
     ' Status as the form should persist it in the header (SaveDataButton path).
@@ -324,7 +324,7 @@ Public NotInheritable Class VelratoDocumentStateMark
         If word = "معلق" OrElse word = "مقفل" OrElse word = "محذوف" OrElse word = "مرحل" OrElse word = "مرحل ومقفل" Then
             Dim target = info.Target
             Dim markColor = StateColor(word)
-            VelratoPendingDocumentWatermark.Draw(e.Graphics, target.ClientRectangle, "مستند " & word, markColor)
+            SilaPendingDocumentWatermark.Draw(e.Graphics, target.ClientRectangle, "مستند " & word, markColor)
         End If
     End Sub
 

@@ -33,15 +33,15 @@ Public NotInheritable Class VelratoDomainCatalog
     End Function
 
     Public Shared Function InferDomainFromText(userText As String) As String
-        If VelratoBusinessRules.IsReceiptReportText(userText) Then
+        If SilaBusinessRules.IsReceiptReportText(userText) Then
             Return "receipts"
         End If
 
-        If VelratoBusinessRules.IsInvoiceReportText(userText) Then
+        If SilaBusinessRules.IsInvoiceReportText(userText) Then
             Return "invoices"
         End If
 
-        If VelratoBusinessRules.IsJournalMovementReportRequestText(userText) Then
+        If SilaBusinessRules.IsJournalMovementReportRequestText(userText) Then
             Return "journals"
         End If
 

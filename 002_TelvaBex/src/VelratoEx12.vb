@@ -86,7 +86,7 @@ Public NotInheritable Class VelratoProductionReceiptService
         ' The lock hints are added only inside a caller's transaction. There they keep a
         ' concurrent creation from adding a second receipt for this work order until commit.
         Dim lockSuffix As String = If(transaction Is Nothing, "", " WITH(UPDLOCK,HOLDLOCK)")
-        Dim receipts As DataTable = VelratoStockMutationSql.Query(connection, transaction, "SELECT f.FatoraID,f.DocumentType,f.StoreID,s.SheetName,ISNULL(f.DocumentWait,1) DocumentWait FROM dbo.TblFatora f" & lockSuffix & " JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType WHERE f.GarmetraAmalID=@work AND s.DocumentType=16 AND ISNULL(f.Del,0)<>1", "@work", workOrderID)
+        Dim receipts As DataTable = SilaStockMutationSql.Query(connection, transaction, "SELECT f.FatoraID,f.DocumentType,f.StoreID,s.SheetName,ISNULL(f.DocumentWait,1) DocumentWait FROM dbo.TblFatora f" & lockSuffix & " JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType WHERE f.GarmetraAmalID=@work AND s.DocumentType=16 AND ISNULL(f.Del,0)<>1", "@work", workOrderID)
         If receipts.Rows.Count = 0 Then Return Nothing
         ' More than one active receipt is treated as an error rather than picking one.
         If receipts.Rows.Count <> 1 Then Throw New InvalidOperationException("يوجد أكثر من مستند استلام لأمر العمل. راجع المستندات قبل المتابعة.")
@@ -109,7 +109,7 @@ Public NotInheritable Class VelratoProductionReceiptService
     ''' must match.
     ''' </summary>
     Private Shared Function ReadSheet(connection As SqlClient.SqlConnection, transaction As SqlClient.SqlTransaction, sheetID As Long, userNumber As Long) As DataRow
-        Dim sheets As DataTable = VelratoStockMutationSql.Query(connection, transaction, "SELECT s.SheetID,s.SheetName,s.TblNoName FROM dbo.TblSheet s WITH(HOLDLOCK) WHERE s.SheetID=@sheet AND s.DocumentType=16 AND ISNULL(s.Del,0)<>1 AND (@user=0 OR s.SheetID IN(SELECT gs.SheetID FROM dbo.TblGroupAndSheet gs WHERE gs.GroupNo IN(" & VelratoWorkspaceAuthorizationService.RoleGroupNumbersSql(userNumber) & ")))", "@sheet", sheetID, "@user", userNumber)
+        Dim sheets As DataTable = SilaStockMutationSql.Query(connection, transaction, "SELECT s.SheetID,s.SheetName,s.TblNoName FROM dbo.TblSheet s WITH(HOLDLOCK) WHERE s.SheetID=@sheet AND s.DocumentType=16 AND ISNULL(s.Del,0)<>1 AND (@user=0 OR s.SheetID IN(SELECT gs.SheetID FROM dbo.TblGroupAndSheet gs WHERE gs.GroupNo IN(" & VelratoWorkspaceAuthorizationService.RoleGroupNumbersSql(userNumber) & ")))", "@sheet", sheetID, "@user", userNumber)
         If sheets.Rows.Count <> 1 Then Throw New InvalidOperationException("دفتر استلام الإنتاج غير متاح أو لا تملك صلاحية استخدامه.")
         Return sheets.Rows(0)
     End Function
@@ -141,7 +141,7 @@ Public NotInheritable Class VelratoProductionReceiptService
                 Try
                     ' Locking the work-order row serializes concurrent receipt creation for the
                     ' same order.
-                    Dim work As DataTable = VelratoStockMutationSql.Query(connection, transaction, "SELECT ItemID,UnitID,StoreID,GarmetraAmalType FROM dbo.TblGarmetraAmal WITH(UPDLOCK,HOLDLOCK) WHERE GarmetraAmalID=@work AND ISNULL(Del,0)<>1", "@work", request.WorkOrderID)
+                    Dim work As DataTable = SilaStockMutationSql.Query(connection, transaction, "SELECT ItemID,UnitID,StoreID,GarmetraAmalType FROM dbo.TblGarmetraAmal WITH(UPDLOCK,HOLDLOCK) WHERE GarmetraAmalID=@work AND ISNULL(Del,0)<>1", "@work", request.WorkOrderID)
                     If work.Rows.Count <> 1 Then Throw New InvalidOperationException("أمر العمل غير موجود أو رقمه مكرر.")
                     Dim workRow As DataRow = work.Rows(0)
                     If Convert.ToInt64(workRow("ItemID")) <> request.ItemID OrElse Convert.ToInt64(workRow("UnitID")) <> request.UnitID OrElse
@@ -153,7 +153,7 @@ Public NotInheritable Class VelratoProductionReceiptService
                     ' request.SheetID. This early return skips history publishing.
                     result = FindReceipt(connection, transaction, request.WorkOrderID, request.UserNumber)
                     If result IsNot Nothing Then
-                        VelratoStockMutationSql.Commit(transaction)
+                        SilaStockMutationSql.Commit(transaction)
                         Return result
                     End If
 
@@ -164,9 +164,9 @@ Public NotInheritable Class VelratoProductionReceiptService
                     If Not Regex.IsMatch(tableName, "\ATblFatoraEstelamNo(?:_[0-9]+)?\z", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant) Then Throw New InvalidOperationException("جدول ترقيم دفتر استلام الإنتاج غير صالح.")
                     ' The receipt number is read from the identity via OUTPUT INSERTED.FatoraID,
                     ' so the column must be an identity.
-                    If Not VelratoStockMutationSql.Exists(connection, transaction, "SELECT 1 FROM sys.columns WHERE object_id=OBJECT_ID(@table) AND name=N'FatoraID' AND is_identity=1", "@table", "dbo." & tableName) Then Throw New InvalidOperationException("ترقيم دفتر الاستلام لا يحتوي على هوية صحيحة.")
+                    If Not SilaStockMutationSql.Exists(connection, transaction, "SELECT 1 FROM sys.columns WHERE object_id=OBJECT_ID(@table) AND name=N'FatoraID' AND is_identity=1", "@table", "dbo." & tableName) Then Throw New InvalidOperationException("ترقيم دفتر الاستلام لا يحتوي على هوية صحيحة.")
 
-                    Dim unit As DataTable = VelratoStockMutationSql.Query(connection, transaction, "SELECT u.UnitKmia,ISNULL(i.ItemHasSlahia,0) ItemHasSlahia,ISNULL(i.ItemHasSerialNumber,0) ItemHasSerialNumber FROM dbo.TblUnity u WITH(UPDLOCK,HOLDLOCK) JOIN dbo.TblItem i WITH(UPDLOCK,HOLDLOCK) ON i.ItemID=u.ItemID WHERE u.UnitID=@unit AND u.ItemID=@item AND ISNULL(i.Del,0)<>1 AND ISNULL(i.ItemStopHaraka,0)<>1", "@unit", request.UnitID, "@item", request.ItemID)
+                    Dim unit As DataTable = SilaStockMutationSql.Query(connection, transaction, "SELECT u.UnitKmia,ISNULL(i.ItemHasSlahia,0) ItemHasSlahia,ISNULL(i.ItemHasSerialNumber,0) ItemHasSerialNumber FROM dbo.TblUnity u WITH(UPDLOCK,HOLDLOCK) JOIN dbo.TblItem i WITH(UPDLOCK,HOLDLOCK) ON i.ItemID=u.ItemID WHERE u.UnitID=@unit AND u.ItemID=@item AND ISNULL(i.Del,0)<>1 AND ISNULL(i.ItemStopHaraka,0)<>1", "@unit", request.UnitID, "@item", request.ItemID)
                     If unit.Rows.Count <> 1 OrElse Decimal.Compare(Convert.ToDecimal(unit.Rows(0)("UnitKmia")), request.UnitFactor) <> 0 Then Throw New InvalidOperationException("وحدة المنتج أو معاملها تغيرت، أو تم إيقاف حركة الصنف.")
                     If Convert.ToInt64(unit.Rows(0)("ItemHasSerialNumber")) <> 0 Then Throw New InvalidOperationException("المنتج يتطلب أرقامًا تسلسلية؛ أدخلها من شاشة الاستلام قبل إكمال أمر العمل.")
                     Dim hasExpiry As Boolean = Convert.ToInt64(unit.Rows(0)("ItemHasSlahia")) <> 0
@@ -180,23 +180,23 @@ Public NotInheritable Class VelratoProductionReceiptService
                         New With {.Sql = "SELECT 1 FROM dbo.TblStore WITH(HOLDLOCK) WHERE StoreID=@id", .ID = request.StoreID},
                         New With {.Sql = "SELECT 1 FROM dbo.TblTree WITH(HOLDLOCK) WHERE TreeID=@id AND ISNULL(Del,0)<>1", .ID = request.TreeID},
                         New With {.Sql = "SELECT 1 FROM dbo.TblCurrency WITH(HOLDLOCK) WHERE CurrID=@id", .ID = request.CurrencyID}}
-                        If Not VelratoStockMutationSql.Exists(connection, transaction, requiredReference.Sql, "@id", requiredReference.ID) Then Throw New InvalidOperationException("المخزن أو حساب التشغيل أو العملة غير موجود.")
+                        If Not SilaStockMutationSql.Exists(connection, transaction, requiredReference.Sql, "@id", requiredReference.ID) Then Throw New InvalidOperationException("المخزن أو حساب التشغيل أو العملة غير موجود.")
                     Next
                     ' The same TreeCostID is written as TreeCostID, FromTreeCostID and
                     ' ToTreeCostID.
-                    If request.TreeCostID <> 0 AndAlso Not VelratoStockMutationSql.Exists(connection, transaction, "SELECT 1 FROM dbo.TblTreeCost WITH(HOLDLOCK) WHERE TreeCostID=@id", "@id", request.TreeCostID) Then Throw New InvalidOperationException("مركز التكلفة غير موجود.")
+                    If request.TreeCostID <> 0 AndAlso Not SilaStockMutationSql.Exists(connection, transaction, "SELECT 1 FROM dbo.TblTreeCost WITH(HOLDLOCK) WHERE TreeCostID=@id", "@id", request.TreeCostID) Then Throw New InvalidOperationException("مركز التكلفة غير موجود.")
                     ' Only approved entries count here: a null DocumentWait is treated as pending
                     ' and excluded.
-                    Dim workCost As Decimal = Decimal.Round(Convert.ToDecimal(VelratoStockMutationSql.Scalar(connection, transaction, "SELECT ISNULL(SUM(ma-da),0) FROM dbo.TblQaid WITH(HOLDLOCK) WHERE GarmetraAmalID=@work AND ISNULL(DocumentWait,1)<>1 AND ISNULL(Del,0)<>1", "@work", request.WorkOrderID)), 3, MidpointRounding.AwayFromZero)
+                    Dim workCost As Decimal = Decimal.Round(Convert.ToDecimal(SilaStockMutationSql.Scalar(connection, transaction, "SELECT ISNULL(SUM(ma-da),0) FROM dbo.TblQaid WITH(HOLDLOCK) WHERE GarmetraAmalID=@work AND ISNULL(DocumentWait,1)<>1 AND ISNULL(Del,0)<>1", "@work", request.WorkOrderID)), 3, MidpointRounding.AwayFromZero)
                     If Decimal.Compare(workCost, request.Total) <> 0 Then Throw New InvalidOperationException("تغيرت تكلفة أمر العمل. أعد حساب التكلفة ثم أنشئ الاستلام.")
 
                     ' OUTPUT INTO a table variable is allowed even when the target table has
                     ' enabled triggers; plain OUTPUT is not.
-                    Dim receiptID As Long = Convert.ToInt64(VelratoStockMutationSql.Scalar(connection, transaction, "DECLARE @ids TABLE(ID bigint); INSERT dbo." & VelratoStockMutationSql.Quote(tableName) & "(SaveUser) OUTPUT INSERTED.FatoraID INTO @ids VALUES(@user); SELECT ID FROM @ids;", "@user", request.UserNumber))
+                    Dim receiptID As Long = Convert.ToInt64(SilaStockMutationSql.Scalar(connection, transaction, "DECLARE @ids TABLE(ID bigint); INSERT dbo." & SilaStockMutationSql.Quote(tableName) & "(SaveUser) OUTPUT INSERTED.FatoraID INTO @ids VALUES(@user); SELECT ID FROM @ids;", "@user", request.UserNumber))
                     If receiptID <= 0 Then Throw New InvalidOperationException("لم يتم الحصول على رقم مستند الاستلام.")
                     ' The header is saved pending (DocumentWait 1), with rate 1 and all six totals
                     ' equal to Total. THROW aborts if the number is already used in this sheet.
-                    VelratoStockMutationSql.Execute(connection, transaction, "IF EXISTS(SELECT 1 FROM dbo.TblFatora WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@id AND DocumentType=@sheet) THROW 51000,N'رقم المستند مستخدم في الدفتر.',1; INSERT dbo.TblFatora(FatoraID,DocumentType,TreeID,TreeCostID,GarmetraAmalID,FromTreeCostID,ToTreeCostID,DocumentDate,DocumentWait,StoreID,SaveUser,SaveDate,SaveTime,CurrID,CurrSarf,Del,FatoraTotal,FatoraAlsafy,FatoraAlbaqy,CurrFatoraTotal,CurrFatoraAlsafy,CurrFatoraAlbaqy) VALUES(@id,@sheet,@tree,@cost,@work,@cost,@cost,@day,1,@store,@user,@day,@time,@currency,1,0,@total,@total,@total,@total,@total,@total); IF @@ROWCOUNT<>1 THROW 51000,N'لم يتم حفظ رأس الاستلام.',1;", "@id", receiptID, "@sheet", request.SheetID, "@tree", request.TreeID, "@cost", request.TreeCostID, "@work", request.WorkOrderID, "@day", create.Date, "@time", create.TimeOfDay, "@store", request.StoreID, "@user", request.UserNumber, "@currency", request.CurrencyID, "@total", request.Total)
+                    SilaStockMutationSql.Execute(connection, transaction, "IF EXISTS(SELECT 1 FROM dbo.TblFatora WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@id AND DocumentType=@sheet) THROW 51000,N'رقم المستند مستخدم في الدفتر.',1; INSERT dbo.TblFatora(FatoraID,DocumentType,TreeID,TreeCostID,GarmetraAmalID,FromTreeCostID,ToTreeCostID,DocumentDate,DocumentWait,StoreID,SaveUser,SaveDate,SaveTime,CurrID,CurrSarf,Del,FatoraTotal,FatoraAlsafy,FatoraAlbaqy,CurrFatoraTotal,CurrFatoraAlsafy,CurrFatoraAlbaqy) VALUES(@id,@sheet,@tree,@cost,@work,@cost,@cost,@day,1,@store,@user,@day,@time,@currency,1,0,@total,@total,@total,@total,@total,@total); IF @@ROWCOUNT<>1 THROW 51000,N'لم يتم حفظ رأس الاستلام.',1;", "@id", receiptID, "@sheet", request.SheetID, "@tree", request.TreeID, "@cost", request.TreeCostID, "@work", request.WorkOrderID, "@day", create.Date, "@time", create.TimeOfDay, "@store", request.StoreID, "@user", request.UserNumber, "@currency", request.CurrencyID, "@total", request.Total)
                     ' Example: Total 100 and Quantity 3 give 33.333; Total 100 and BaseQuantity 36
                     ' give baseCost 2.778. Sum stores Total itself, so price * quantity can differ
                     ' from it by rounding.
@@ -204,17 +204,17 @@ Public NotInheritable Class VelratoProductionReceiptService
                     Dim baseCost As Decimal = Decimal.Round(request.Total / request.BaseQuantity, 3, MidpointRounding.AwayFromZero)
                     ' The base quantity goes in as incoming (KmiaShra) with KmiaPay 0. The note
                     ' holds the yyMMddHHmmss creation stamp.
-                    VelratoStockMutationSql.Execute(connection, transaction, "INSERT dbo.TblFatoraHaraka(FatoraID,DocumentType,TreeCostID,GarmetraAmalID,ItemID,ItemName,UnitID,UnitKmia,FatoraKmia,Kmia,KmiaShra,KmiaPay,CurrSar,Sar,Sum,ItemCost,Note,RecNote,CurrID,CurrSarf,StoreID,HideRow) VALUES(@id,@sheet,@cost,@work,@item,@name,@unit,@factor,@quantity,@base,@base,0,@price,@price,@total,@baseCost,N'',@note,@currency,1,@store,0); IF @@ROWCOUNT<>1 THROW 51000,N'لم يتم حفظ حركة الاستلام.',1;", "@id", receiptID, "@sheet", request.SheetID, "@cost", request.TreeCostID, "@work", request.WorkOrderID, "@item", request.ItemID, "@name", If(request.ItemName, ""), "@unit", request.UnitID, "@factor", request.UnitFactor, "@quantity", request.Quantity, "@base", request.BaseQuantity, "@price", price, "@total", request.Total, "@baseCost", baseCost, "@note", create.ToString("yyMMddHHmmss", Globalization.CultureInfo.InvariantCulture), "@currency", request.CurrencyID, "@store", request.StoreID)
+                    SilaStockMutationSql.Execute(connection, transaction, "INSERT dbo.TblFatoraHaraka(FatoraID,DocumentType,TreeCostID,GarmetraAmalID,ItemID,ItemName,UnitID,UnitKmia,FatoraKmia,Kmia,KmiaShra,KmiaPay,CurrSar,Sar,Sum,ItemCost,Note,RecNote,CurrID,CurrSarf,StoreID,HideRow) VALUES(@id,@sheet,@cost,@work,@item,@name,@unit,@factor,@quantity,@base,@base,0,@price,@price,@total,@baseCost,N'',@note,@currency,1,@store,0); IF @@ROWCOUNT<>1 THROW 51000,N'لم يتم حفظ حركة الاستلام.',1;", "@id", receiptID, "@sheet", request.SheetID, "@cost", request.TreeCostID, "@work", request.WorkOrderID, "@item", request.ItemID, "@name", If(request.ItemName, ""), "@unit", request.UnitID, "@factor", request.UnitFactor, "@quantity", request.Quantity, "@base", request.BaseQuantity, "@price", price, "@total", request.Total, "@baseCost", baseCost, "@note", create.ToString("yyMMddHHmmss", Globalization.CultureInfo.InvariantCulture), "@currency", request.CurrencyID, "@store", request.StoreID)
                     ' Applies only to expiry-tracked items and targets the single line inserted
                     ' above.
-                    If hasExpiry Then VelratoStockMutationSql.Execute(connection, transaction, "UPDATE dbo.TblFatoraHaraka SET SlahiaDate=@expiry WHERE FatoraID=@id AND DocumentType=@sheet AND ItemID=@item", "@expiry", request.ExpiryDate.Value.Date, "@id", receiptID, "@sheet", request.SheetID, "@item", request.ItemID)
-                    VelratoInventoryAtomicOperations.RefreshStock(request.ItemID, request.StoreID, connection, transaction, True)
-                    VelratoDimensionTags.ApplyWorkOrderProjectToInvoice(connection, transaction, receiptID, request.SheetID, request.WorkOrderID)
+                    If hasExpiry Then SilaStockMutationSql.Execute(connection, transaction, "UPDATE dbo.TblFatoraHaraka SET SlahiaDate=@expiry WHERE FatoraID=@id AND DocumentType=@sheet AND ItemID=@item", "@expiry", request.ExpiryDate.Value.Date, "@id", receiptID, "@sheet", request.SheetID, "@item", request.ItemID)
+                    SilaInventoryAtomicOperations.RefreshStock(request.ItemID, request.StoreID, connection, transaction, True)
+                    SilaDimensionTags.ApplyWorkOrderProjectToInvoice(connection, transaction, receiptID, request.SheetID, request.WorkOrderID)
                     ' Runs inside the open transaction, so an exception here rolls back the whole
                     ' receipt.
                     If beforeCommit IsNot Nothing Then beforeCommit()
 
-                    VelratoStockMutationSql.Commit(transaction)
+                    SilaStockMutationSql.Commit(transaction)
                     result = New VelratoProductionReceiptResult With {.FatoraID = receiptID, .SheetID = request.SheetID, .SheetName = Convert.ToString(sheetRow("SheetName")), .IsApproved = False, .WasExisting = False}
                 Catch
                     Try
@@ -230,7 +230,7 @@ Public NotInheritable Class VelratoProductionReceiptService
         ' History is written outside the transaction, so a failure here leaves the committed
         ' receipt in place.
         userHistory.DocumentID = result.FatoraID
-        VelratoStockMutationSql.PublishHistory(connectionString, userHistory)
+        SilaStockMutationSql.PublishHistory(connectionString, userHistory)
         Return result
     End Function
 End Class

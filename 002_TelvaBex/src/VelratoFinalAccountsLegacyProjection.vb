@@ -332,7 +332,7 @@ Friend NotInheritable Class VelratoFinalAccountsLegacyProjection
 
         Ds.Tables.Add(dtAldakhl)
 
-        Dim balanceAccounts = New VelratoFinalAccountsBalanceAccounts(rows(SilaFinalAccountsRead.BalanceAccounts))
+        Dim balanceAccounts = New SilaFinalAccountsBalanceAccounts(rows(SilaFinalAccountsRead.BalanceAccounts))
         ' The catalog is copied so the result does not share the source DataTable.
         Return New SilaFinalAccountsResult(
             Ds, rows(SilaFinalAccountsRead.AccountCatalog).Copy(), inv, sumArbahCurrent, balanceAccounts, scope.HasTradingFilter)

@@ -92,7 +92,7 @@ Friend NotInheritable Class VelratoFinalAccountsService
         If westafadaMen_CostCenter = True Then
             WhereClause &= " AND a.TreeCostID=" & _OBJ.ToDec(TreeCostID)
         End If
-        WhereClause &= VelratoDimensionTags.ProjectCondition("b.ProjectID", ProjectID)
+        WhereClause &= SilaDimensionTags.ProjectCondition("b.ProjectID", ProjectID)
         WhereClause &= BranchWhereClause
 
         ' All inventory queries depend on InventoryMode being 0.
@@ -113,7 +113,7 @@ Friend NotInheritable Class VelratoFinalAccountsService
                     If westafadaMen_CostCenter = True Then
                         westafada_westCostCenter_D = " AND a.TreeCostID=" & _OBJ.ToDec(TreeCostID)
                     End If
-                    westafada_westCostCenter_D &= VelratoDimensionTags.ProjectCondition("a.ProjectID", ProjectID)
+                    westafada_westCostCenter_D &= SilaDimensionTags.ProjectCondition("a.ProjectID", ProjectID)
                     westafada_westCostCenter_D &= TblFatoraHarakaBranchWhereClause
 
                     ' BETWEEN includes both ends of the period. This reads journal movement on the
@@ -132,7 +132,7 @@ Friend NotInheritable Class VelratoFinalAccountsService
                 If westafadaMen_CostCenter = True Then
                     westafada_westCostCenter_D_qaid = " AND a.TreeCostID=" & _OBJ.ToDec(TreeCostID)
                 End If
-                westafada_westCostCenter_D_qaid &= VelratoDimensionTags.ProjectCondition("a.ProjectID", ProjectID)
+                westafada_westCostCenter_D_qaid &= SilaDimensionTags.ProjectCondition("a.ProjectID", ProjectID)
                 westafada_westCostCenter_D_qaid &= TblFatoraHarakaBranchWhereClause
 
                 ' This journal-based opening is read from IsQaidFirst entries and is added
@@ -163,7 +163,7 @@ Friend NotInheritable Class VelratoFinalAccountsService
         If westafadaMen_CostCenter = True Then
             WhereClause_For_Trading &= " And a.TreeCostID=" & _OBJ.ToDec(TreeCostID)
         End If
-        WhereClause_For_Trading &= VelratoDimensionTags.ProjectCondition("a.ProjectID", ProjectID)
+        WhereClause_For_Trading &= SilaDimensionTags.ProjectCondition("a.ProjectID", ProjectID)
         WhereClause_For_Trading &= TblFatoraHarakaBranchWhereClause
         If DatFilter Then
             WhereClause_For_Trading &= " And b.DocumentDate BETWEEN '" & DateBegin_AsState & "' AND '" & DateEnd_AsState & "' "
@@ -227,7 +227,7 @@ Friend NotInheritable Class VelratoFinalAccountsService
         If _OBJ.ToDec(TreeCostID) <> 0 Then
             WhereClause_For_BalancesAccount &= " AND a.TreeCostID=" & _OBJ.ToDec(TreeCostID)
         End If
-        WhereClause_For_BalancesAccount &= VelratoDimensionTags.ProjectCondition("a.ProjectID", ProjectID)
+        WhereClause_For_BalancesAccount &= SilaDimensionTags.ProjectCondition("a.ProjectID", ProjectID)
         WhereClause_For_BalancesAccount &= TblFatoraHarakaBranchWhereClause
         ' The balance sheet is cumulative: it has an upper date bound only, so every movement up
         ' to the period end is counted.
@@ -280,7 +280,7 @@ Friend NotInheritable Class VelratoFinalAccountsService
             If _OBJ.ToDec(TreeCostID) <> 0 Then
                 WhereClause_For_For_OperatingMovement &= " AND b.TreeCostID=" & _OBJ.ToDec(TreeCostID)
             End If
-            WhereClause_For_For_OperatingMovement &= VelratoDimensionTags.ProjectCondition("b.ProjectID", ProjectID)
+            WhereClause_For_For_OperatingMovement &= SilaDimensionTags.ProjectCondition("b.ProjectID", ProjectID)
             WhereClause_For_For_OperatingMovement &= BranchWhereClause
 
             If FromDate <> Nothing And ToDate <> Nothing Then

@@ -250,7 +250,7 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
         Dim priorUnclosed As Decimal = StatementAmount(package.FinancialPosition, "LineCode", "EQUITY_PRIOR_UNCLOSED", amountColumn, scale)
         ' The prior-period unclosed equity line is added to the statement-implied result before it
         ' is compared with the legacy balance-implied profit.
-        Dim currentBalanceResult As Decimal = RoundMoney(VelratoFinancialStatementParityCalculator.BalanceImpliedProfit(profit, assets, liabilitiesEquity) + priorUnclosed)
+        Dim currentBalanceResult As Decimal = RoundMoney(SilaFinancialStatementParityCalculator.BalanceImpliedProfit(profit, assets, liabilitiesEquity) + priorUnclosed)
         Dim success As Boolean = True
 
         success = CompareAndAppend(package, prefix & "LEGACY_PROFIT_REFERENCE", "PERFORMANCE", profit, reference.Profit, "صافي الربح أو الخسارة" & suffix, "حساب الأرباح والخسائر القديم" & suffix) AndAlso success
@@ -705,8 +705,8 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
         ' Values are added by position, so they must follow the column order of the Diagnostics
         ' table.
         package.Diagnostics.Rows.Add(severity, code, statementCode, message, treeID, treeName,
-            RoundMoney(amount), 0L, 0L, VelratoFinancialDiagnosticPolicy.KindText(severity, code),
-            VelratoFinancialDiagnosticPolicy.CanOverride(severity, code))
+            RoundMoney(amount), 0L, 0L, SilaFinancialDiagnosticPolicy.KindText(severity, code),
+            SilaFinancialDiagnosticPolicy.CanOverride(severity, code))
     End Sub
 
     ''' <summary>
@@ -775,8 +775,8 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
     ''' opened. Direct reads use a 240-second timeout.
     ''' </summary>
     Private Shared Function ExecuteTable(ByVal connectionString As String, ByVal sql As String, ByVal ParamArray parameters As SqlParameter()) As DataTable
-        If VelratoCapturedFinancialRead.IsActive Then
-            Return VelratoCapturedFinancialRead.Table(connectionString, sql, parameters, False)
+        If SilaCapturedFinancialRead.IsActive Then
+            Return SilaCapturedFinancialRead.Table(connectionString, sql, parameters, False)
         End If
 
         Dim table As New DataTable()
@@ -794,8 +794,8 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
     End Function
 
     Private Shared Function ExecuteScalar(ByVal connectionString As String, ByVal sql As String, ByVal ParamArray parameters As SqlParameter()) As Object
-        If VelratoCapturedFinancialRead.IsActive Then
-            Return VelratoCapturedFinancialRead.Scalar(connectionString, sql, parameters, False)
+        If SilaCapturedFinancialRead.IsActive Then
+            Return SilaCapturedFinancialRead.Scalar(connectionString, sql, parameters, False)
         End If
 
         Using connection As New SqlConnection(connectionString)
@@ -842,7 +842,7 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
     End Function
 
     Private Shared Function RoundMoney(ByVal value As Decimal) As Decimal
-        Return VelratoFinancialStatementParityCalculator.RoundMoney(value)
+        Return SilaFinancialStatementParityCalculator.RoundMoney(value)
     End Function
 
     ''' <summary>

@@ -11,7 +11,7 @@ Public NotInheritable Class VelratoFinancialStatementsSchemaService
     Public Shared Function EnsureSchema(Optional ByVal connectionString As String = Nothing) As String
         ' This call sits outside the Try, so an exception from it propagates to the caller instead
         ' of being returned as a message.
-        VelratoCapturedFinancialRead.DemandWritesAllowed()
+        SilaCapturedFinancialRead.DemandWritesAllowed()
         Try
             Dim cn = ResolveConnectionString(connectionString)
             Dim securityUpdated = False
@@ -50,7 +50,7 @@ Public NotInheritable Class VelratoFinancialStatementsSchemaService
         Catch ex As Exception
             ' Every failure inside the Try becomes a user-facing message rather than an exception.
             ' Callers must treat any non-empty return as failure.
-            Return "تعذر تجهيز مخطط القوائم المالية." & Environment.NewLine & VelratoDatabaseSchemaUpdateService.FormatSchemaErrorForUser(ex.Message)
+            Return "تعذر تجهيز مخطط القوائم المالية." & Environment.NewLine & SilaDatabaseSchemaUpdateService.FormatSchemaErrorForUser(ex.Message)
         End Try
     End Function
 
@@ -410,8 +410,8 @@ Public NotInheritable Class VelratoFinancialStatementsSchemaService
 
     Public Shared Function ResolveConnectionString(ByVal connectionString As String) As String
         ' In captured mode the captured source replaces even an explicit connection string.
-        If VelratoCapturedFinancialRead.IsActive Then
-            Return VelratoCapturedFinancialRead.ResolveSource(connectionString)
+        If SilaCapturedFinancialRead.IsActive Then
+            Return SilaCapturedFinancialRead.ResolveSource(connectionString)
         End If
         ' A blank or whitespace argument means the application's current connection. Failure
         ' throws rather than returning "".
@@ -856,7 +856,7 @@ Public NotInheritable Class VelratoFinancialStatementsSchemaService
             If table.Rows.Count = 0 Then Exit Sub
             TelvaBexModule.UserDt = table
             TelvaBexModule.UserDr = table.Rows(0)
-            VelratoLegacyPermissionProjection.Apply(TelvaBexModule.UserDr, userID)
+            SilaLegacyPermissionProjection.Apply(TelvaBexModule.UserDr, userID)
         Catch
         End Try
     End Sub
@@ -866,8 +866,8 @@ Public NotInheritable Class VelratoFinancialStatementsSchemaService
     ''' parameter objects on every call, as all callers here do.
     ''' </summary>
     Private Shared Function ExecuteTable(ByVal connectionString As String, ByVal sql As String, ByVal ParamArray parameters() As SqlParameter) As DataTable
-        If VelratoCapturedFinancialRead.IsActive Then
-            Return VelratoCapturedFinancialRead.Table(connectionString, sql, parameters, False)
+        If SilaCapturedFinancialRead.IsActive Then
+            Return SilaCapturedFinancialRead.Table(connectionString, sql, parameters, False)
         End If
         Dim result As New DataTable()
         Using c As New SqlConnection(connectionString)

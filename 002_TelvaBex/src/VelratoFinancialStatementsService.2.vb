@@ -43,13 +43,13 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
         If legacyReference IsNot Nothing AndAlso legacyReference.Current IsNot Nothing AndAlso legacyReference.Current.TreeJardType = 0 Then
             ' When TreeJardType is 0 for this period, the calculator replaces cost of sales using
             ' opening and closing inventory. This must run before gross profit is derived.
-            currentValues("COST_OF_SALES") = VelratoFinancialStatementParityCalculator.ApplyPeriodicInventoryToCostOfSales(
+            currentValues("COST_OF_SALES") = SilaFinancialStatementParityCalculator.ApplyPeriodicInventoryToCostOfSales(
                 currentValues("COST_OF_SALES"),
                 legacyReference.Current.InventoryOpening,
                 legacyReference.Current.InventoryClosing)
         End If
         If legacyReference IsNot Nothing AndAlso legacyReference.Comparative IsNot Nothing AndAlso legacyReference.Comparative.TreeJardType = 0 Then
-            comparativeValues("COST_OF_SALES") = VelratoFinancialStatementParityCalculator.ApplyPeriodicInventoryToCostOfSales(
+            comparativeValues("COST_OF_SALES") = SilaFinancialStatementParityCalculator.ApplyPeriodicInventoryToCostOfSales(
                 comparativeValues("COST_OF_SALES"),
                 legacyReference.Comparative.InventoryOpening,
                 legacyReference.Comparative.InventoryClosing)
@@ -138,10 +138,10 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
         If legacyReference IsNot Nothing AndAlso legacyReference.Current IsNot Nothing AndAlso legacyReference.Current.TreeJardType = 0 Then
             ' This overwrites, not adds to, whatever mapped inventory accounts gathered. So it
             ' must come after the mapping loop, and each period is replaced on its own.
-            totals.CurrentByCode("INVENTORY") = VelratoFinancialStatementParityCalculator.PeriodicInventoryPositionAmount(legacyReference.Current.InventoryClosing)
+            totals.CurrentByCode("INVENTORY") = SilaFinancialStatementParityCalculator.PeriodicInventoryPositionAmount(legacyReference.Current.InventoryClosing)
         End If
         If legacyReference IsNot Nothing AndAlso legacyReference.Comparative IsNot Nothing AndAlso legacyReference.Comparative.TreeJardType = 0 Then
-            totals.ComparativeByCode("INVENTORY") = VelratoFinancialStatementParityCalculator.PeriodicInventoryPositionAmount(legacyReference.Comparative.InventoryClosing)
+            totals.ComparativeByCode("INVENTORY") = SilaFinancialStatementParityCalculator.PeriodicInventoryPositionAmount(legacyReference.Comparative.InventoryClosing)
         End If
 
         ' A missing period key falls back to a new EquityValues instead of throwing.

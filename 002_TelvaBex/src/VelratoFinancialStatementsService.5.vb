@@ -108,7 +108,7 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
         End If
         ' The target period is linked to the comparative only after the package has saved
         ' successfully.
-        Dim saveResult As SilaFinancialOperationResult = SavePreparedPackage(sourcePackage, sourcePeriodResult.ID, sourceDatabase, VelratoFinancialIssueStatus.Imported)
+        Dim saveResult As SilaFinancialOperationResult = SavePreparedPackage(sourcePackage, sourcePeriodResult.ID, sourceDatabase, SilaFinancialIssueStatus.Imported)
         If saveResult.Success Then
             ExecuteNonQuery(CurrentConnectionString(),
                 "UPDATE dbo.TblFinancialStatementPeriod SET ComparativePeriodID=@ComparativePeriodID WHERE PeriodID=@TargetPeriodID",
@@ -152,7 +152,7 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
     End Sub
 
     Private Shared Sub AddDiagnostic(result As SilaFinancialStatementPackageResult, severity As String, code As String, statementCode As String, message As String, Optional treeID As Long = 0, Optional treeName As String = "", Optional amount As Decimal = 0D, Optional qaidID As Long = 0, Optional idNumber As Long = 0)
-        result.Diagnostics.Rows.Add(severity, code, statementCode, message, treeID, treeName, RoundMoney(amount), qaidID, idNumber, VelratoFinancialDiagnosticPolicy.KindText(severity, code), VelratoFinancialDiagnosticPolicy.CanOverride(severity, code))
+        result.Diagnostics.Rows.Add(severity, code, statementCode, message, treeID, treeName, RoundMoney(amount), qaidID, idNumber, SilaFinancialDiagnosticPolicy.KindText(severity, code), SilaFinancialDiagnosticPolicy.CanOverride(severity, code))
     End Sub
 
     ''' <summary>

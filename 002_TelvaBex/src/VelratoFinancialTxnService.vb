@@ -258,7 +258,7 @@ Public NotInheritable Class VelratoFinancialTxnService
         Dim candidate As New Plan
         ' Only books returned for this user, session branch and DocumentKind are accepted, so the
         ' id of any other book is refused.
-        Dim books = VelratoAccountTransactionService.LoadBooks(c, tx, userNo, sessionBranchId, {DocumentKind})
+        Dim books = SilaAccountTransactionService.LoadBooks(c, tx, userNo, sessionBranchId, {DocumentKind})
         candidate.Sheet = books.AsEnumerable().FirstOrDefault(Function(b) Num(b("SheetID")) = draft.SheetID)
         If candidate.Sheet Is Nothing Then Return Refused("BOOK", "الدفتر المختار ليس دفتر سند مالي مسموحًا لك؛ اختر دفترًا من دفاترك.")
         candidate.SheetName = Txt(candidate.Sheet("SheetName"))
@@ -277,7 +277,7 @@ Public NotInheritable Class VelratoFinancialTxnService
         If candidate.Note.Length > 500 Then Return Refused("NOTE", "البيان أطول من 500 حرف.")
         If draft.ProjectItemID > 0 AndAlso draft.ProjectID <= 0 Then Return Refused("PROJECT", "اختر المشروع قبل بنده.")
 
-        candidate.BaseCurrID = VelratoAccountTransactionService.BaseCurrencyId(c, tx)
+        candidate.BaseCurrID = SilaAccountTransactionService.BaseCurrencyId(c, tx)
         ' A currency id of 0 or less means the base currency. The rate then stays at the Plan
         ' default of 1.
         candidate.CurrID = If(draft.CurrID <= 0, candidate.BaseCurrID, draft.CurrID)
@@ -417,7 +417,7 @@ Public NotInheritable Class VelratoFinancialTxnService
                     userNo As Long, classes As IDictionary(Of Long, String)) As SilaAccountTxnAccount
         ' Outside a transaction, or without a preloaded class map, the general account reader
         ' resolves the class itself.
-        If tx Is Nothing OrElse classes Is Nothing Then Return VelratoAccountTransactionService.ReadAccount(c, tx, cs, treeID, userNo)
+        If tx Is Nothing OrElse classes Is Nothing Then Return SilaAccountTransactionService.ReadAccount(c, tx, cs, treeID, userNo)
         Dim resolved = ""
         classes.TryGetValue(treeID, resolved)
         If Scalar(c, tx, "SELECT COL_LENGTH(N'dbo.TblTree',N'AccountClass')") IsNot Nothing Then
@@ -430,7 +430,7 @@ Public NotInheritable Class VelratoFinancialTxnService
         End If
         ' When the column is missing or no account in the chain has a class, the preloaded class
         ' for this id is used, otherwise "".
-        Return VelratoAccountTransactionService.ReadAccountWithClass(c, tx, cs, treeID, userNo, If(resolved, ""))
+        Return SilaAccountTransactionService.ReadAccountWithClass(c, tx, cs, treeID, userNo, If(resolved, ""))
     End Function
 
 #End Region
@@ -453,7 +453,7 @@ Public NotInheritable Class VelratoFinancialTxnService
         If Not isCreate AndAlso Not rights.EditDraft Then Return Refused("RIGHTS", "ليس لديك صلاحية تعديل «سند مالي» المعلّق.")
         If asApproved AndAlso Not rights.Approve Then Return Refused("RIGHTS", "ليس لديك صلاحية اعتماد «سند مالي»؛ احفظه معلّقًا ليعتمده من يملك الاعتماد.")
         Dim committed = False
-        Dim tokenLines As New Dictionary(Of VelratoFinancialTxnLine, Long)
+        Dim tokenLines As New Dictionary(Of SilaFinancialTxnLine, Long)
         Try
             Using c As New SqlConnection(cs)
                 c.Open()
@@ -483,7 +483,7 @@ Public NotInheritable Class VelratoFinancialTxnService
                     ' transaction begins.
                     Dim accountIds = draft.Lines.Where(Function(line) line IsNot Nothing).SelectMany(Function(line) New Long() {line.TreeID, line.PendingControlTreeID}).Concat(New Long() {draft.HeaderTreeID}).Where(Function(id) id > 0).Distinct()
                     For Each accountId In accountIds
-                        pendingAccounts(accountId) = VelratoAccountClassService.ResolveClassFor(cs, accountId)
+                        pendingAccounts(accountId) = SilaAccountClassService.ResolveClassFor(cs, accountId)
                     Next
                 End If
 
@@ -591,7 +591,7 @@ Public NotInheritable Class VelratoFinancialTxnService
         ' Once Commit has been called, an error cannot tell whether the data was saved. The
         ' message asks the user to reopen the document before trying again.
         If committed Then Return Refused("COMMIT_UNKNOWN", "لم يصل تأكيد الحفظ وقد يكون السند حُفظ؛ أعد فتحه قبل المحاولة مرة أخرى.")
-        Return Refused(VelratoAccountTransactionService.ErrorCode(ex), VelratoAccountTransactionService.ErrorMessage(ex).Replace("السطر", "السند"))
+        Return Refused(SilaAccountTransactionService.ErrorCode(ex), SilaAccountTransactionService.ErrorMessage(ex).Replace("السطر", "السند"))
     End Function
 
     ' A re-submission with the same save token returns the document already
@@ -638,7 +638,7 @@ Public NotInheritable Class VelratoFinancialTxnService
         If draft.BranchID > 0 Then qaid("BranchID") = draft.BranchID
         ' A non-zero confidentiality level on a database without the voucher column throws, which
         ' rolls the save back. A level of 0 is written only where the column exists.
-        qaid("DocumentClassification") = CByte(VelratoDocumentClassification.Parse(CInt(draft.DocumentClassification.GetValueOrDefault())))
+        qaid("DocumentClassification") = CByte(SilaDocumentClassification.Parse(CInt(draft.DocumentClassification.GetValueOrDefault())))
         If CByte(draft.DocumentClassification.GetValueOrDefault()) <> 0 AndAlso Not ColumnExists(c, tx, "TblFinancialTxn", "DocumentClassification") Then
             Throw New InvalidOperationException("حدّث حماية المستندات قبل اختيار السرية.")
         End If
@@ -718,7 +718,7 @@ Public NotInheritable Class VelratoFinancialTxnService
         ' A draft without a level keeps the stored level. A non-zero level needs the column on
         ' both tables.
         If draft.DocumentClassification.HasValue Then
-            Dim classification = CByte(VelratoDocumentClassification.Parse(CInt(draft.DocumentClassification.Value)))
+            Dim classification = CByte(SilaDocumentClassification.Parse(CInt(draft.DocumentClassification.Value)))
             If Not ColumnExists(c, tx, "TblFinancialTxn", "DocumentClassification") OrElse Not ColumnExists(c, tx, "TblQaidNo", "DocumentClassification") Then
                 If classification <> 0 Then Throw New InvalidOperationException("حدّث حماية المستندات قبل اختيار السرية.")
             Else
@@ -809,7 +809,7 @@ Public NotInheritable Class VelratoFinancialTxnService
         Run(c, tx, "UPDATE dbo.TblFinancialTxn SET DocumentWait=0,EditUser=@u,EditDate=@d,EditTime=@t WHERE DocumentType=@s AND FinancialTxnID=@id", "@u", userNo, "@d", now.Date, "@t", now.TimeOfDay, "@s", sheetId, "@id", financialTxnId)
         ' The balance journals are refreshed only on a company without the
         ' heavy-data flag.
-        If Not SkipBalances(c, tx) Then VelratoInventoryAtomicOperations.RefreshJournal(qaidId, c, tx)
+        If Not SkipBalances(c, tx) Then SilaInventoryAtomicOperations.RefreshJournal(qaidId, c, tx)
         ' The currency cost is recalculated on every approval, even when the balance refresh is
         ' skipped.
         RecalculateCurrency(c, tx, header)
@@ -819,7 +819,7 @@ Public NotInheritable Class VelratoFinancialTxnService
     Private Shared Sub RecalculateCurrency(c As SqlConnection, tx As SqlTransaction, header As DataRow)
         ' A voucher with currency 0 triggers no recalculation.
         Dim currency = CInt(Num(header("CurrID")))
-        If currency > 0 Then VelratoReceiptEntryService.RecalculateCurrencyCost(c, tx, currency, CInt(VelratoAccountTransactionService.BaseCurrencyId(c, tx)))
+        If currency > 0 Then SilaReceiptEntryService.RecalculateCurrencyCost(c, tx, currency, CInt(SilaAccountTransactionService.BaseCurrencyId(c, tx)))
     End Sub
 
 #End Region
@@ -893,7 +893,7 @@ Public NotInheritable Class VelratoFinancialTxnService
                 If postStateCode <> "" Then Return Refused("CHANGED", "تغيّر السند أثناء إلغاء الاعتماد (" & postStateCode & ")؛ أعد فتحه.")
                 Dim now = DateTime.Now
                 Run(c, tx, "UPDATE dbo.TblFinancialTxn SET DocumentWait=1,EditUser=@u,EditDate=@d,EditTime=@t WHERE DocumentType=@s AND FinancialTxnID=@id", "@u", userNo, "@d", now.Date, "@t", now.TimeOfDay, "@s", sheetId, "@id", financialTxnId)
-                If Not SkipBalances(c, tx) Then VelratoInventoryAtomicOperations.RefreshJournal(qaidId, c, tx)
+                If Not SkipBalances(c, tx) Then SilaInventoryAtomicOperations.RefreshJournal(qaidId, c, tx)
                 RecalculateCurrency(c, tx, header)
                 Return New SilaFinancialTxnResult With {.Succeeded = True, .FinancialTxnID = financialTxnId, .SheetID = sheetId, .QaidID = qaidId, .DocumentNo = Txt(header("DocumentNo")), .IsPending = True, .Message = "أُلغي اعتماد «سند مالي» رقم " & Txt(header("DocumentNo")) & " وعاد معلّقًا."}
             End Function,
@@ -952,7 +952,7 @@ Public NotInheritable Class VelratoFinancialTxnService
                     If postStateCode <> "" Then Return Refused("CHANGED", "تغيّر السند أثناء الحذف (" & postStateCode & ")؛ أعد فتحه.")
                     Run(c, tx, "UPDATE dbo.TblQaidNo SET DeleteUser=@u,DeleteDate=@d,DeleteTime=@t WHERE QaidID=@q", "@u", userNo, "@d", now.Date, "@t", now.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture), "@q", qaidId)
                     If wasPending Then
-                        If Not SkipBalances(c, tx) Then VelratoInventoryAtomicOperations.RefreshJournal(qaidId, c, tx)
+                        If Not SkipBalances(c, tx) Then SilaInventoryAtomicOperations.RefreshJournal(qaidId, c, tx)
                         RecalculateCurrency(c, tx, header)
                     End If
                 End If
@@ -995,7 +995,7 @@ Public NotInheritable Class VelratoFinancialTxnService
         If postStateCode <> "" Then Return Refused("CHANGED", "تغيّر السند أثناء إلغاء الاعتماد (" & postStateCode & ")؛ أعد فتحه.")
         Dim now = DateTime.Now
         Run(c, tx, "UPDATE dbo.TblFinancialTxn SET DocumentWait=1,EditUser=@u,EditDate=@d,EditTime=@t WHERE DocumentType=@s AND FinancialTxnID=@id", "@u", userNo, "@d", now.Date, "@t", now.TimeOfDay, "@s", sheetId, "@id", financialTxnId)
-        If Not SkipBalances(c, tx) Then VelratoInventoryAtomicOperations.RefreshJournal(qaidId, c, tx)
+        If Not SkipBalances(c, tx) Then SilaInventoryAtomicOperations.RefreshJournal(qaidId, c, tx)
         RecalculateCurrency(c, tx, header)
         Return New SilaFinancialTxnResult With {.Succeeded = True, .FinancialTxnID = financialTxnId, .SheetID = sheetId, .QaidID = qaidId, .DocumentNo = Txt(header("DocumentNo")), .IsPending = True, .Message = "أُلغي اعتماد «سند مالي» رقم " & Txt(header("DocumentNo")) & " وعاد معلّقًا."}
     End Function
@@ -1018,7 +1018,7 @@ Public NotInheritable Class VelratoFinancialTxnService
             If postStateCode <> "" Then Return Refused("CHANGED", "تغيّر السند أثناء الحذف (" & postStateCode & ")؛ أعد فتحه.")
             Run(c, tx, "UPDATE dbo.TblQaidNo SET DeleteUser=@u,DeleteDate=@d,DeleteTime=@t WHERE QaidID=@q", "@u", userNo, "@d", now.Date, "@t", now.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture), "@q", qaidId)
             If wasPending Then
-                If Not SkipBalances(c, tx) Then VelratoInventoryAtomicOperations.RefreshJournal(qaidId, c, tx)
+                If Not SkipBalances(c, tx) Then SilaInventoryAtomicOperations.RefreshJournal(qaidId, c, tx)
                 RecalculateCurrency(c, tx, header)
             End If
         End If
@@ -1037,7 +1037,7 @@ Public NotInheritable Class VelratoFinancialTxnService
         If asApproved AndAlso Not rights.Approve Then Return Refused("RIGHTS", "ليس لديك صلاحية اعتماد «سند مالي»؛ احفظه معلّقًا ليعتمده من يملك الاعتماد.")
         Dim refusal As SilaFinancialTxnResult = Nothing
         If Not WithinSheet(c, tx, draft.SheetID, refusal) Then Return refusal
-        Dim tokenLines As New Dictionary(Of VelratoFinancialTxnLine, Long)
+        Dim tokenLines As New Dictionary(Of SilaFinancialTxnLine, Long)
         Try
             ' The class map starts empty, so line classes come only from each account's classified
             ' ancestors.
@@ -1148,7 +1148,7 @@ Public NotInheritable Class VelratoFinancialTxnService
                 .DocumentNo = Txt(r("DocumentNo")), .QaidID = Num(r("QaidID")), .IsPending = (Num(r("DocumentWait")) = 1), .IsLocked = (Num(r("QaidDon")) <> 0),
                 .IsDeleted = (Num(r("Del")) <> 0), .ShiftID = Num(r("ShiftID")), .SaveUser = Num(r("SaveUser")), .HeaderTreeName = Txt(r("HeaderTreeName"))}
             ' The confidentiality level is read off the voucher row when the column exists.
-            draft.DocumentClassification = If(dt.Columns.Contains("DocumentClassification"), VelratoDocumentClassification.Parse(r("DocumentClassification")), SilaDocumentClassificationLevel.Normal)
+            draft.DocumentClassification = If(dt.Columns.Contains("DocumentClassification"), SilaDocumentClassification.Parse(r("DocumentClassification")), SilaDocumentClassificationLevel.Normal)
             If dt.Columns.Contains("ReminderDate") AndAlso Not IsDBNull(r("ReminderDate")) Then draft.ReminderDate = Convert.ToDateTime(r("ReminderDate"), Globalization.CultureInfo.InvariantCulture).Date
             If dt.Columns.Contains("ReminderTime") AndAlso Not IsDBNull(r("ReminderTime")) Then draft.ReminderTime = DirectCast(r("ReminderTime"), TimeSpan)
             If dt.Columns.Contains("ReminderNote") Then draft.ReminderNote = If(IsDBNull(r("ReminderNote")), "", Convert.ToString(r("ReminderNote"), Globalization.CultureInfo.InvariantCulture).Trim())
@@ -1162,7 +1162,7 @@ Public NotInheritable Class VelratoFinancialTxnService
             ' Lines load in insertion order (IDNumber). Amounts come from the document-currency
             ' columns, so saving again recomputes base amounts from the stored rate.
             For Each row As DataRow In lines.Rows
-                draft.Lines.Add(New VelratoFinancialTxnLine With {.TreeID = Num(row("TreeID")), .Debit = Dec(row("Currma")), .Credit = Dec(row("Currda")),
+                draft.Lines.Add(New SilaFinancialTxnLine With {.TreeID = Num(row("TreeID")), .Debit = Dec(row("Currma")), .Credit = Dec(row("Currda")),
                     .TreeCostID = Num(row("TreeCostID")), .ProjectID = Num(row("ProjectID")), .ProjectItemID = Num(row("ProjectItemID")),
                     .Note = Txt(row("Note")), .TreeName = Txt(row("TreeName"))})
             Next
@@ -1201,7 +1201,7 @@ Public NotInheritable Class VelratoFinancialTxnService
     Public Shared Function LoadBooks(cs As String, userNo As Long, sessionBranchId As Long) As DataTable
         Using c As New SqlConnection(cs)
             c.Open()
-            Return VelratoAccountTransactionService.LoadBooks(c, Nothing, userNo, sessionBranchId, {DocumentKind})
+            Return SilaAccountTransactionService.LoadBooks(c, Nothing, userNo, sessionBranchId, {DocumentKind})
         End Using
     End Function
 
@@ -1209,7 +1209,7 @@ Public NotInheritable Class VelratoFinancialTxnService
     ''' narrowed by a branch condition.</summary>
     Public Shared Function ListMovements(cs As String, treeId As Long, fromDate As Date, toDate As Date, Optional branchCondition As String = "") As DataTable
         If treeId <= 0 OrElse Not SilaFinancialTxnRights.FromCurrentSession().Access Then Return New DataTable
-        Return VelratoAccountTransactionService.LoadMovements(cs, treeId, 0, fromDate, toDate, branchCondition)
+        Return SilaAccountTransactionService.LoadMovements(cs, treeId, 0, fromDate, toDate, branchCondition)
     End Function
 
     ''' <summary>Desktop parity for the book main-account range: an account is

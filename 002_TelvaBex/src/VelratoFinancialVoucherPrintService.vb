@@ -130,7 +130,7 @@ Friend NotInheritable Class VelratoFinancialVoucherPrintService
                     If Not costs.ContainsKey(cost) Then costs.Add(cost, Text(d, "CostName"))
                     ' سطر الرئيسي معروض ضمن إجماليات العرض من الهيدر ولا يُضاف هنا للتجنب التكرار.
                     If Number(d, "TreeID") <> draft.HeaderTreeID Then
-                        draft.Lines.Add(New VelratoFinancialTxnLine With {
+                        draft.Lines.Add(New SilaFinancialTxnLine With {
                             .TreeID = CLng(Number(d, "TreeID")), .TreeName = Text(d, "AccountName"),
                             .TreeCostID = cost, .Debit = Number(d, "Currma"), .Credit = Number(d, "Currda"), .Note = Text(d, "Note")
                         })

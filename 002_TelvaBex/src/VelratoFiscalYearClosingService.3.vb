@@ -81,7 +81,7 @@ Partial Public NotInheritable Class VelratoFiscalYearClosingService
             Dim registeredTable = ToText(row("TblNoName"))
             ' An explicit TblNoName wins; otherwise type 22 uses TblKhedmaNo and other types the
             ' base name from NumberingTableBase.
-            If registeredTable = "" Then registeredTable = If(docType = 22, "TblKhedmaNo", VelratoBookService.NumberingTableBase(docType, noNameTable))
+            If registeredTable = "" Then registeredTable = If(docType = 22, "TblKhedmaNo", SilaBookService.NumberingTableBase(docType, noNameTable))
             If String.IsNullOrWhiteSpace(registeredTable) Then Continue For
             If Not sheetsByTable.ContainsKey(registeredTable) Then sheetsByTable(registeredTable) = New List(Of Long)()
             sheetsByTable(registeredTable).Add(sheetID)

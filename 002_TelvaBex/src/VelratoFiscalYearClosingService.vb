@@ -321,7 +321,7 @@ Partial Public NotInheritable Class VelratoFiscalYearClosingService
     End Function
 
     Private Shared Function OpeningModeDescription(mode As SilaFiscalYearOpeningMode) As String
-        Return VelratoFiscalYearOpeningModeText.Description(mode)
+        Return SilaFiscalYearOpeningModeText.Description(mode)
     End Function
 
     ''' <summary>

@@ -70,8 +70,8 @@ Public NotInheritable Class VelratoForeignCurrencyWorkspaceDashboardProvider
             String.Empty)
         Dim detailSql = "SELECT TOP(100) e.EsalID AS RecordID,e.DocumentType AS SheetID,s.DocumentType AS BaseDocumentType, CASE WHEN s.DocumentType=19 THEN N'شراء عملة' ELSE N'بيع عملة' END AS [نوع الحركة], e.DocumentNo AS [الرقم],e.DocumentDate AS [التاريخ],s.SheetName AS [الدفتر], ISNULL(NULLIF(c.CurrName,N''),N'غير محددة') AS [العملة]" & detailCurrencyColumns & ", CASE WHEN ISNULL(e.DocumentWait,0)=1 THEN N'معلق' ELSE N'معتمد' END AS [الحالة]" & fromSql & drilldownWhere & searchWhere & " ORDER BY e.DocumentDate DESC,e.EsalID DESC"
 
-        Dim metricsTask = VelratoWorkspaceSectionDataLoader.LoadAsync("ForeignCurrency.Metrics", metricsSql, QueryParameters(context), "تعذر تحميل مؤشرات العملات الأجنبية.", cancellationToken)
-        Dim chartTask = VelratoWorkspaceSectionDataLoader.LoadAsync("ForeignCurrency.Chart", chartSql, QueryParameters(context), "تعذر تحميل تحليل العملات الأجنبية.", cancellationToken)
+        Dim metricsTask = SilaWorkspaceSectionDataLoader.LoadAsync("ForeignCurrency.Metrics", metricsSql, QueryParameters(context), "تعذر تحميل مؤشرات العملات الأجنبية.", cancellationToken)
+        Dim chartTask = SilaWorkspaceSectionDataLoader.LoadAsync("ForeignCurrency.Chart", chartSql, QueryParameters(context), "تعذر تحميل تحليل العملات الأجنبية.", cancellationToken)
         Dim loadResults = Await Task.WhenAll(metricsTask, chartTask)
 
         Dim metricsResult = loadResults(0)

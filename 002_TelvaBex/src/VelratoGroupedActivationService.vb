@@ -5,7 +5,7 @@ Imports System
 Imports System.Collections.Generic
 Imports System.Data
 Imports System.Data.SqlClient
-Imports TelvaBex.VelratoGroupedProtocol
+Imports TelvaBex.SilaGroupedProtocol
 
 ''' <summary>
 ''' Sole owner of grouped license stored-procedure names and bindings.
@@ -53,7 +53,7 @@ Public NotInheritable Class VelratoGroupedActivationService
                 ' Describe needs no device identity; the other operations resolve it on the
                 ' connection that is already open.
                 Dim wire = If(request.Operation = SilaGroupedOperation.Describe, Nothing,
-                              VelratoDeviceIdentity.ForServer(connection, request.DeviceFingerprint,
+                              SilaDeviceIdentity.ForServer(connection, request.DeviceFingerprint,
                                                            _commandTimeoutSeconds))
                 ' New String(0) {} is a one-element array holding Nothing. Binding writes and
                 ' calls without a wire therefore run exactly once, and CreateCommand falls back to
@@ -72,11 +72,11 @@ Public NotInheritable Class VelratoGroupedActivationService
                             Using adapter = New SqlDataAdapter(command)
                                 Dim dataSet = New DataSet()
                                 adapter.Fill(dataSet)
-                                Dim parsed = VelratoGroupedProtocol.Parse(dataSet, request, True)
+                                Dim parsed = SilaGroupedProtocol.Parse(dataSet, request, True)
                                 ' Only a DeviceLease outcome records the wire as accepted; denials
                                 ' and other outcomes leave it unrecorded.
                                 If parsed.Outcome = SilaGroupedOutcome.DeviceLease Then
-                                    VelratoDeviceIdentity.RecordAccepted(wire)
+                                    SilaDeviceIdentity.RecordAccepted(wire)
                                 End If
                                 Return parsed
                             End Using
@@ -89,13 +89,13 @@ Public NotInheritable Class VelratoGroupedActivationService
 
                 ' Reached only when LookupCandidates returns an empty list, because the last
                 ' iteration always returns or throws.
-                Return VelratoGroupedProtocol.Failure(
+                Return SilaGroupedProtocol.Failure(
                     request, SilaGroupedOutcome.ServerRejected, Nothing)
             Catch ex As SqlException
                 ' These two numbers are also checked for replacement requests in
                 ' ClassifySqlFailure; here they make ForgetServer run before classification.
                 If ex.Number = 8144 OrElse ex.Number = 201 Then
-                    VelratoDeviceIdentity.ForgetServer(connection)
+                    SilaDeviceIdentity.ForgetServer(connection)
                 End If
                 ' Every error number is kept, because classification depends on the whole set and
                 ' not on the first error.
@@ -117,7 +117,7 @@ Public NotInheritable Class VelratoGroupedActivationService
                 Next
                 Return ClassifySqlFailure(request, numbers, serverReason)
             Catch ex As DataException
-                Return VelratoGroupedProtocol.Failure(
+                Return SilaGroupedProtocol.Failure(
                     request, SilaGroupedOutcome.InvalidResponse, Nothing)
             End Try
         End Using
@@ -182,41 +182,41 @@ Public NotInheritable Class VelratoGroupedActivationService
         If request.ReplacementRequestId <> Guid.Empty AndAlso numbers IsNot Nothing AndAlso
            (numbers.Contains(8144) OrElse numbers.Contains(201) OrElse
             numbers.Contains(ProcedureMissingErrorNumber)) Then
-            Return VelratoGroupedProtocol.Failure(
+            Return SilaGroupedProtocol.Failure(
                 request, SilaGroupedOutcome.ServerRejected,
                 "REPLACEMENT_CENTER_UPDATE_REQUIRED")
         End If
         If allTransportErrors Then
-            Return VelratoGroupedProtocol.Failure(
+            Return SilaGroupedProtocol.Failure(
                 request, SilaGroupedOutcome.TransportUnavailable, Nothing)
         End If
         ' Only this exact number maps to SERVER_BINDING_MISSING; other SQL
         ' errors remain ServerRejected.
         If request.Operation = SilaGroupedOperation.DeviceLease AndAlso numbers IsNot Nothing AndAlso
            numbers.Count = 1 AndAlso numbers(0) = BindingMissingErrorNumber Then
-            Return VelratoGroupedProtocol.Failure(
+            Return SilaGroupedProtocol.Failure(
                 request, SilaGroupedOutcome.ServerRejected, "SERVER_BINDING_MISSING")
         End If
         ' Duplicate seat keys mean the device is bound to another code; other
         ' activation denials are taken from the VELRATO server reason.
         If request.Operation = SilaGroupedOperation.Activate AndAlso numbers IsNot Nothing AndAlso numbers.Count >= 1 Then
             If numbers.Contains(2601) OrElse numbers.Contains(2627) Then
-                Return VelratoGroupedProtocol.Failure(
+                Return SilaGroupedProtocol.Failure(
                     request, SilaGroupedOutcome.ServerRejected, "DEVICE_HAS_OTHER_CODE")
             End If
             ' The duplicate-key check runs first and wins over any server reason. Server codes
             ' surface only for replacement requests, CODE_NOT_FOUND or CODE_BOUND_ELSEWHERE|…; any
             ' other code becomes ServerRejected without a reason.
-            Dim serverCode = VelratoGroupedProtocol.ServerReason(serverReason)
+            Dim serverCode = SilaGroupedProtocol.ServerReason(serverReason)
             If serverCode IsNot Nothing Then
                 If request.ReplacementRequestId <> Guid.Empty OrElse serverCode = "CODE_NOT_FOUND" OrElse
                    serverCode.StartsWith("CODE_BOUND_ELSEWHERE|", StringComparison.Ordinal) Then
-                    Return VelratoGroupedProtocol.Failure(
+                    Return SilaGroupedProtocol.Failure(
                         request, SilaGroupedOutcome.ServerRejected, serverCode)
                 End If
             End If
         End If
-        Return VelratoGroupedProtocol.Failure(
+        Return SilaGroupedProtocol.Failure(
             request, SilaGroupedOutcome.ServerRejected, Nothing)
     End Function
 

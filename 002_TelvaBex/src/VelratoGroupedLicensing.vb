@@ -478,7 +478,7 @@ Friend NotInheritable Class VelratoGroupedPersistence
             If response.DeviceTerms IsNot Nothing OrElse response.DecisionUtc.HasValue Then Throw New InvalidDataException("Invalid resource state shape.")
         End If
         header.Rows.Add(row)
-        Dim parsed = VelratoGroupedProtocol.Parse(set_, wireRequest, True)
+        Dim parsed = SilaGroupedProtocol.Parse(set_, wireRequest, True)
         If Not parsed.Outcome = response.Outcome OrElse Not parsed.Scope = response.Scope OrElse Not parsed.AgreementId = response.AgreementId OrElse Not parsed.DeviceSeatId = response.DeviceSeatId OrElse Not parsed.ResourceSeatId = response.ResourceSeatId Then Throw New InvalidDataException("Persisted grouped protocol rejected.")
         Return parsed
     End Function

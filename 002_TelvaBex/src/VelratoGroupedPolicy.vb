@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System
 Imports System.Collections.Generic
-Imports TelvaBex.VelratoGroupedProtocol
+Imports TelvaBex.SilaGroupedProtocol
 
 ''' <summary>
 ''' Deterministic post-server policy for grouped licensing. It deliberately

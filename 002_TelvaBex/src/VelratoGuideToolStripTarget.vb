@@ -27,7 +27,7 @@ Friend NotInheritable Class VelratoGuideToolStripTarget
 
     Private Shared Function SourceSlots(root As Control) As List(Of Tuple(Of String, Object))
         Dim slots As New List(Of Tuple(Of String, Object))()
-        For Each container In VelratoGuideTourTargets.Descendants(root)
+        For Each container In SilaGuideTourTargets.Descendants(root)
             Dim currentType = container.GetType()
             ' Walks only types from the root's assembly, so fields declared by framework base
             ' classes are never collected as slots.
@@ -91,7 +91,7 @@ Friend NotInheritable Class VelratoGuideToolStripTarget
 
     Private Shared Function Menus(root As Control, key As String) As List(Of ToolStrip)
         Dim matches As New List(Of ToolStrip)
-        For Each container In VelratoGuideTourTargets.Descendants(root)
+        For Each container In SilaGuideTourTargets.Descendants(root)
             Dim strip = TryCast(container, ToolStrip)
             If strip IsNot Nothing AndAlso String.Equals(strip.Name, key, StringComparison.Ordinal) Then
                 matches.Add(strip)

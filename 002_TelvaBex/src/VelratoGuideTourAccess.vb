@@ -17,12 +17,12 @@ Friend NotInheritable Class VelratoGuideTourAccess
             Dim targetBar = If([step].OpenBar <> String.Empty, [step].OpenBar, defaultBar)
             Dim openBarIsLegacy = targetBar <> String.Empty AndAlso VelratoGuideTourPermissionNames.IsKnownLegacyField(targetBar)
             Dim openBarIsSystemEntry = targetBar <> String.Empty AndAlso VelratoGuideTourPermissionNames.IsKnownSystemEntry(targetBar)
-            Dim openBarIsDerivedEntry = targetBar <> String.Empty AndAlso VelratoGuideRuntime.IsDerivedEntry(targetBar)
+            Dim openBarIsDerivedEntry = targetBar <> String.Empty AndAlso SilaGuideRuntime.IsDerivedEntry(targetBar)
             If targetBar <> String.Empty AndAlso Not openBarIsLegacy AndAlso Not openBarIsSystemEntry AndAlso Not openBarIsDerivedEntry Then
                 Return "AuthorizationError"
             End If
 
-            Dim audience = VelratoGuideRuntime.CurrentAudience(False)
+            Dim audience = SilaGuideRuntime.CurrentAudience(False)
             ' The "Unknown" checks run before the matching "Skipped" checks, so a missing audience
             ' value gives an unknown status rather than a skip. A negative SystemType counts as
             ' unknown.
@@ -33,7 +33,7 @@ Friend NotInheritable Class VelratoGuideTourAccess
             If [step].Scope <> String.Empty AndAlso Not VelratoModuleAccessService.ScopeAvailable([step].Scope) Then Return "SkippedLicense"
             If targetBar <> String.Empty Then
                 If openBarIsLegacy AndAlso Not VelratoPermissionEvaluator.CanExecuteLegacyField(targetBar, False) Then Return "SkippedPermission"
-                If openBarIsDerivedEntry AndAlso Not VelratoGuideRuntime.CanUseDerivedEntry(targetBar) Then Return "SkippedPermission"
+                If openBarIsDerivedEntry AndAlso Not SilaGuideRuntime.CanUseDerivedEntry(targetBar) Then Return "SkippedPermission"
 
                 Dim bar = NativeEntryMain(context)
                 ' System and derived entries need a single main form and wait until one is found.
@@ -54,7 +54,7 @@ Friend NotInheritable Class VelratoGuideTourAccess
 
             If [step].SheetContextMember <> String.Empty Then
                 If context Is Nothing Then Return "WaitingForContext"
-                Dim value = VelratoGuideTourTargets.Member(context.Root, [step].SheetContextMember, True)
+                Dim value = SilaGuideTourTargets.Member(context.Root, [step].SheetContextMember, True)
                 ' The editor is unwrapped to EditValue before the Control check, so an editor
                 ' yields its value rather than its Text.
                 Dim edit = TryCast(value, DevExpress.XtraEditors.BaseEdit)

@@ -159,11 +159,11 @@ Public NotInheritable Class VelratoGuideTourCatalog
         Dim tours As New List(Of SilaGuideTourDef)()
         If source Is Nothing OrElse source.IsDisposed Then Return tours
 
-        VelratoGuideRuntime.IdentityFor(source)
+        SilaGuideRuntime.IdentityFor(source)
         For Each item In LoadAll().Where(Function(t) t.Topic = topicId AndAlso IdentityMatchesSource(t, source))
             Dim candidateSource = VelratoGuideTourState.SourceRoot(item, source)
             If candidateSource IsNot Nothing AndAlso
-               VelratoGuideTourTargets.NativeModeStatus(candidateSource, item.NativeFormTypes, item.NativeFormCaption) = String.Empty Then
+               SilaGuideTourTargets.NativeModeStatus(candidateSource, item.NativeFormTypes, item.NativeFormCaption) = String.Empty Then
                 Dim matched = VelratoGuideTourState.Matches(item.EntryWhen, candidateSource)
                 ' A condition result of Nothing, meaning unknown, counts as not matched.
                 If matched.HasValue AndAlso matched.Value Then
@@ -187,10 +187,10 @@ Public NotInheritable Class VelratoGuideTourCatalog
         ' When native form types are declared, they decide the match and the identity string is
         ' not compared.
         If definition.NativeFormTypes.Length > 0 Then
-            Return VelratoGuideTourTargets.NativeModeStatus(owner, definition.NativeFormTypes, definition.NativeFormCaption) = String.Empty
+            Return SilaGuideTourTargets.NativeModeStatus(owner, definition.NativeFormTypes, definition.NativeFormCaption) = String.Empty
         End If
 
-        Return String.Equals(definition.Identity, VelratoGuideRuntime.IdentityFor(owner), StringComparison.OrdinalIgnoreCase)
+        Return String.Equals(definition.Identity, SilaGuideRuntime.IdentityFor(owner), StringComparison.OrdinalIgnoreCase)
     End Function
 
     Public Shared Function TopicEntryChoices(topicId As String) As List(Of SilaGuideTourDef)
@@ -227,10 +227,10 @@ Public NotInheritable Class VelratoGuideTourCatalog
 
         Dim nativeTours = LoadAll().Where(Function(t) t.Identity <> String.Empty AndAlso
                                          t.NativeFormTypes.Length > 0 AndAlso
-                                         VelratoGuideTourTargets.TypeMatches(source.GetType(), t.Identity.Split("@"c)(0))).ToList()
+                                         SilaGuideTourTargets.TypeMatches(source.GetType(), t.Identity.Split("@"c)(0))).ToList()
         If nativeTours.Count = 0 Then Return False
 
-        Dim formType = VelratoGuideTourTargets.NativeFormType(source)
+        Dim formType = SilaGuideTourTargets.NativeFormType(source)
         If Not formType.HasValue Then Return True
 
         Dim topicIds = nativeTours.Where(Function(t) t.NativeFormTypes.Contains(formType.Value) AndAlso
@@ -252,7 +252,7 @@ Public NotInheritable Class VelratoGuideTourCatalog
 
     Public Shared Function FindForContext(topicId As String, source As Control) As SilaGuideTourDef
         If source Is Nothing OrElse source.IsDisposed Then Return Nothing
-        Dim identity = VelratoGuideRuntime.IdentityFor(source)
+        Dim identity = SilaGuideRuntime.IdentityFor(source)
         ' If any topic tour matches the source, only auto-select tours that are currently
         ' available can be chosen. Otherwise selection falls back to the identity lookup.
         If LoadAll().Any(Function(t) t.Topic = topicId AndAlso
@@ -260,7 +260,7 @@ Public NotInheritable Class VelratoGuideTourCatalog
             Return UniquePreferred(AvailableForContext(topicId, source).Where(Function(t) t.AutoSelect).ToList())
         End If
 
-        Return FindForIdentity(topicId, identity, VelratoGuideRuntime.NativeFormTypeFor(source), source.Text)
+        Return FindForIdentity(topicId, identity, SilaGuideRuntime.NativeFormTypeFor(source), source.Text)
     End Function
 
     ''' <summary>

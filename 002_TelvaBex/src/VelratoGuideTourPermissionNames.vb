@@ -19,12 +19,12 @@ Friend NotInheritable Class VelratoGuideTourPermissionNames
         If String.IsNullOrWhiteSpace(name) OrElse
            Not Regex.IsMatch(name, "^[A-Za-z][A-Za-z0-9_]*$") Then Return False
         Try
-            If VelratoPermissionCatalog.FindByLegacyField(name).Count > 0 OrElse
-               VelratoPermissionCatalog.IsDerivedLegacyColumn(name) OrElse
-               VelratoPermissionCatalog.All.Any(
+            If SilaPermissionCatalog.FindByLegacyField(name).Count > 0 OrElse
+               SilaPermissionCatalog.IsDerivedLegacyColumn(name) OrElse
+               SilaPermissionCatalog.All.Any(
                    Function(definition) definition.LegacyFields.Any(
                        Function([field]) String.Equals(
-                           VelratoPermissionCatalog.LegacyColumnAlias([field]),
+                           SilaPermissionCatalog.LegacyColumnAlias([field]),
                            name,
                            StringComparison.OrdinalIgnoreCase))) Then Return True
         Catch
@@ -39,7 +39,7 @@ Friend NotInheritable Class VelratoGuideTourPermissionNames
             Dim tableName As String = Nothing
             ' True only when the exclusion maps to a table name starting with "SystemItem:",
             ' compared case-sensitively.
-            Return VelratoPermissionCatalog.Exclusions.TryGetValue(name, tableName) AndAlso
+            Return SilaPermissionCatalog.Exclusions.TryGetValue(name, tableName) AndAlso
                    tableName IsNot Nothing AndAlso
                    tableName.StartsWith("SystemItem:", StringComparison.Ordinal)
         Catch
@@ -52,15 +52,15 @@ Friend NotInheritable Class VelratoGuideTourPermissionNames
     ''' duplicates removed ignoring case, and sorted. Catalog exceptions are not caught here.
     ''' </summary>
     Friend Shared Function AllKnownLegacyFields() As String()
-        Dim catalogFields = VelratoPermissionCatalog.All.SelectMany(
+        Dim catalogFields = SilaPermissionCatalog.All.SelectMany(
             Function(definition) definition.LegacyFields).ToList()
 
         ' Some structural controls are not declared as explicit legacy
         ' columns, yet their historical identifier may survive inside an old
         ' saved guide file. The parser sanitizer must remove those fragments
         ' without resolving the live control.
-        Return catalogFields.Concat(VelratoPermissionCatalog.DerivedLegacyColumns).
-            Concat(catalogFields.Select(Function([field]) VelratoPermissionCatalog.LegacyColumnAlias([field]))).
+        Return catalogFields.Concat(SilaPermissionCatalog.DerivedLegacyColumns).
+            Concat(catalogFields.Select(Function([field]) SilaPermissionCatalog.LegacyColumnAlias([field]))).
             Where(Function([field]) Not String.IsNullOrWhiteSpace([field])).
             Distinct(StringComparer.OrdinalIgnoreCase).
             OrderBy(Function([field]) [field], StringComparer.OrdinalIgnoreCase).

@@ -70,7 +70,7 @@ Public NotInheritable Class VelratoGuideTourRunner
         ' empty failure.
         _lastStartFailure = String.Empty
         If def Is Nothing OrElse def.Steps.Count = 0 Then Return Nothing
-        _lastStartFailure = VelratoGuideTourTargets.SourceModeFailure(def, source)
+        _lastStartFailure = SilaGuideTourTargets.SourceModeFailure(def, source)
         If _lastStartFailure = String.Empty Then _lastStartFailure = VelratoGuideTourState.StartFailure(def, source)
         If _lastStartFailure <> String.Empty Then Return Nothing
         ' Only one tour runs at a time, and the previous one is finished before the new one is
@@ -147,7 +147,7 @@ Public NotInheritable Class VelratoGuideTourRunner
 
     Public ReadOnly Property VerifiedNativeFormType As Integer?
         Get
-            Return VelratoGuideTourTargets.NativeFormType(SourceControl())
+            Return SilaGuideTourTargets.NativeFormType(SourceControl())
         End Get
     End Property
 
@@ -325,7 +325,7 @@ Public NotInheritable Class VelratoGuideTourRunner
 
     Private Function ContextFor(st As SilaGuideTourStep,
                                 ByRef status As String) As VelratoGuideTourContext
-        status = VelratoGuideTourTargets.SourceModeFailure(_def, SourceControl())
+        status = SilaGuideTourTargets.SourceModeFailure(_def, SourceControl())
         If status <> String.Empty Then Return Nothing
         Dim step_form As String =
                 If(st.FormName <> String.Empty,
@@ -349,7 +349,7 @@ Public NotInheritable Class VelratoGuideTourRunner
                 String.Equals(step_form.Split("@"c)(0),
                               _def.Identity.Split("@"c)(0),
                               StringComparison.OrdinalIgnoreCase)
-        Return VelratoGuideTourTargets.FindContext(step_form, st.FormText,
+        Return SilaGuideTourTargets.FindContext(step_form, st.FormText,
                                                 SourceControl(), _guide,
                                                 status,
                                                 If(same_context_kind, _def.NativeFormTypes, Array.Empty(Of Integer)()),

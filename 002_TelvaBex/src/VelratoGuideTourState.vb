@@ -31,7 +31,7 @@ Friend NotInheritable Class VelratoGuideTourState
         Dim t As String = def.Identity.Split("@"c)(0)
         While c IsNot Nothing
             If Not c.IsDisposed AndAlso
-               VelratoGuideTourTargets.TypeMatches(c.GetType(), t) Then Return c
+               SilaGuideTourTargets.TypeMatches(c.GetType(), t) Then Return c
             c = c.Parent
         End While
         Return Nothing
@@ -92,7 +92,7 @@ Friend NotInheritable Class VelratoGuideTourState
     ''' </summary>
     Private Shared Function FindView(ByVal root As Control, ByVal name As String) As BaseView
         Dim candidates As New List(Of BaseView)
-        For Each grid In VelratoGuideTourTargets.Descendants(root).OfType(Of GridControl)()
+        For Each grid In SilaGuideTourTargets.Descendants(root).OfType(Of GridControl)()
             For Each v As BaseView In grid.ViewCollection
                 If v.Name = name Then candidates.Add(v)
             Next
@@ -126,7 +126,7 @@ Friend NotInheritable Class VelratoGuideTourState
                     End If
                     Return True
                 Case "control", "tab"
-                    Dim visual As Control = VelratoGuideTourTargets.FindControl(root, condition.Target)
+                    Dim visual As Control = SilaGuideTourTargets.FindControl(root, condition.Target)
                     If visual Is Nothing OrElse visual.IsDisposed Then Return False
                     Select Case condition.PropertyName
                         Case "visible" : actual = visual.Visible
@@ -203,7 +203,7 @@ Friend NotInheritable Class VelratoGuideTourState
                         actual = columns(0).Visible
                         Return True
                     End If
-                    Dim treeList As TreeList = TryCast(VelratoGuideTourTargets.FindControl(root, condition.View), TreeList)
+                    Dim treeList As TreeList = TryCast(SilaGuideTourTargets.FindControl(root, condition.View), TreeList)
                     If treeList Is Nothing OrElse condition.PropertyName <> "visible" Then Return False
                     Dim treeColumns = treeList.Columns.Cast(Of TreeListColumn)().
                         Where(Function(c) If(condition.Field = String.Empty,
@@ -212,7 +212,7 @@ Friend NotInheritable Class VelratoGuideTourState
                     actual = treeColumns(0).Visible
                     Return True
                 Case "bar"
-                    Dim bars = VelratoGuideTourTargets.NamedBars(root, condition.Target)
+                    Dim bars = SilaGuideTourTargets.NamedBars(root, condition.Target)
                     If bars.Count <> 1 Then Return False
                     Dim bar = bars(0)
                     Select Case condition.PropertyName

@@ -93,7 +93,7 @@ Friend NotInheritable Class VelratoGuideTourTargetLease
 
 	Private Function Views(root As Control) As List(Of DevExpress.XtraGrid.Views.Base.BaseView)
 		Dim matches As New List(Of DevExpress.XtraGrid.Views.Base.BaseView)
-		For Each grid In VelratoGuideTourTargets.Descendants(root).OfType(Of DevExpress.XtraGrid.GridControl)()
+		For Each grid In SilaGuideTourTargets.Descendants(root).OfType(Of DevExpress.XtraGrid.GridControl)()
 			For Each view As DevExpress.XtraGrid.Views.Base.BaseView In grid.ViewCollection
 				' An empty ViewName matches every view of every grid under the root.
 				If _step.ViewName = String.Empty OrElse String.Equals(view.Name, _step.ViewName, StringComparison.Ordinal) Then matches.Add(view)
@@ -104,11 +104,11 @@ Friend NotInheritable Class VelratoGuideTourTargetLease
 
 	Private Sub Resolve()
 		Dim root As Control = _context.Root
-		Dim owner As Control = If(_step.OwnerControl = String.Empty, root, VelratoGuideTourTargets.FindControl(root, _step.OwnerControl))
+		Dim owner As Control = If(_step.OwnerControl = String.Empty, root, SilaGuideTourTargets.FindControl(root, _step.OwnerControl))
 		If owner Is Nothing Then _constructionStatus = "UnresolvedOwner" : Return
 		Select Case _step.TargetKind
 			Case "explanation" : _control = root : Return
-			Case "control" : _control = VelratoGuideTourTargets.FindControl(owner, TargetName()) : If _control Is Nothing Then Return
+			Case "control" : _control = SilaGuideTourTargets.FindControl(owner, TargetName()) : If _control Is Nothing Then Return
 				If _step.Expect = "click" Then AddHandler _control.Click, AddressOf ControlDone
 				' Text steps complete on Leave, but ControlDone ignores a Leave while the text is
 				' blank.
@@ -120,7 +120,7 @@ Friend NotInheritable Class VelratoGuideTourTargetLease
 			Case "bar" : _control = owner
 				If _step.BarProvider = "toolstrip" Then _menuTarget = VelratoGuideToolStripTarget.Create(owner, _step.MenuPath, TargetName(), _step.Expect = "click", _done, _constructionStatus) : Return
 				If _step.BarProvider = "devexpress" Then
-					Dim bars As List(Of BarItem) = VelratoGuideTourTargets.NamedBars(owner, TargetName())
+					Dim bars As List(Of BarItem) = SilaGuideTourTargets.NamedBars(owner, TargetName())
 					' Exactly one named item is required. With none, _bar stays Nothing and the
 					' constructor reports UnresolvedTarget.
 					If bars.Count = 1 Then _bar = bars(0)
@@ -140,7 +140,7 @@ Friend NotInheritable Class VelratoGuideTourTargetLease
 					Next
 				Next
 				Dim treeMatches As New List(Of Tuple(Of TreeList, DevExpress.XtraTreeList.Columns.TreeListColumn))
-				For Each tree As TreeList In VelratoGuideTourTargets.Descendants(owner).OfType(Of TreeList)()
+				For Each tree As TreeList In SilaGuideTourTargets.Descendants(owner).OfType(Of TreeList)()
 					If _step.ViewName = String.Empty OrElse tree.Name = _step.ViewName Then
 						For Each column As DevExpress.XtraTreeList.Columns.TreeListColumn In tree.Columns
 							If (_step.FieldName <> String.Empty AndAlso column.FieldName = _step.FieldName) OrElse
@@ -164,7 +164,7 @@ Friend NotInheritable Class VelratoGuideTourTargetLease
 				If _step.Expect = "click" Then AddHandler _control.MouseUp, AddressOf ColumnDone
 				Return
 			Case "tab"
-				Dim matches As List(Of XtraTabPage) = VelratoGuideTourTargets.Descendants(owner).OfType(Of XtraTabPage)().
+				Dim matches As List(Of XtraTabPage) = SilaGuideTourTargets.Descendants(owner).OfType(Of XtraTabPage)().
 					Where(Function(p) p.Name = TargetName()).ToList()
 				If matches.Count <> 1 Then
 					If matches.Count > 1 Then _constructionStatus = "AmbiguousTarget"
@@ -204,7 +204,7 @@ Friend NotInheritable Class VelratoGuideTourTargetLease
 		If Not _control.Visible Then Return "WaitingForState"
 		' Reveal is postponed while any grid view under the root is editing. These early returns
 		' leave _revealAttempted unset, so the reveal is retried later.
-		For Each grid In VelratoGuideTourTargets.Descendants(_context.Root).OfType(Of DevExpress.XtraGrid.GridControl)()
+		For Each grid In SilaGuideTourTargets.Descendants(_context.Root).OfType(Of DevExpress.XtraGrid.GridControl)()
 			If grid.ViewCollection.Cast(Of DevExpress.XtraGrid.Views.Base.BaseView)().Any(Function(view) view.IsEditing) Then Return "WaitingForEditorExit"
 		Next
 		If _tree IsNot Nothing AndAlso _tree.ActiveEditor IsNot Nothing Then Return "WaitingForEditorExit"
@@ -278,16 +278,16 @@ Friend NotInheritable Class VelratoGuideTourTargetLease
 		Dim result As Rectangle = Rectangle.Empty
 		Select Case _step.TargetKind
 			Case "control"
-				Dim owner As Control = If(_step.OwnerControl = String.Empty, _context.Root, VelratoGuideTourTargets.FindControl(_context.Root, _step.OwnerControl))
+				Dim owner As Control = If(_step.OwnerControl = String.Empty, _context.Root, SilaGuideTourTargets.FindControl(_context.Root, _step.OwnerControl))
 				' The name is looked up again on each call, so a different control now holding
 				' that name counts as unresolved.
-				If owner Is Nothing OrElse Not ReferenceEquals(VelratoGuideTourTargets.FindControl(owner, TargetName()), _control) Then
+				If owner Is Nothing OrElse Not ReferenceEquals(SilaGuideTourTargets.FindControl(owner, TargetName()), _control) Then
 					Status = "UnresolvedTarget" : Return Rectangle.Empty
 				End If
 				result = _control.RectangleToScreen(_control.ClientRectangle)
 			Case "bar"
 				If _dxPopupTarget IsNot Nothing Then
-					If Not ReferenceEquals(If(_step.OwnerControl = String.Empty, _context.Root, VelratoGuideTourTargets.FindControl(_context.Root, _step.OwnerControl)), _control) Then
+					If Not ReferenceEquals(If(_step.OwnerControl = String.Empty, _context.Root, SilaGuideTourTargets.FindControl(_context.Root, _step.OwnerControl)), _control) Then
 						Status = "UnresolvedTarget" : Return Rectangle.Empty
 					End If
 					result = _dxPopupTarget.Bounds()
@@ -295,7 +295,7 @@ Friend NotInheritable Class VelratoGuideTourTargetLease
 					Return result
 				End If
 				If _menuTarget IsNot Nothing Then
-					Dim ownerControl As Control = If(_step.OwnerControl = String.Empty, _context.Root, VelratoGuideTourTargets.FindControl(_context.Root, _step.OwnerControl))
+					Dim ownerControl As Control = If(_step.OwnerControl = String.Empty, _context.Root, SilaGuideTourTargets.FindControl(_context.Root, _step.OwnerControl))
 					' The toolstrip target's bounds hold only while the owner still resolves to
 					' the control it searched from.
 					If ownerControl Is Nothing OrElse Not ReferenceEquals(ownerControl, _menuTarget.ContextSearchRoot) Then Status = "UnresolvedTarget" : Return Rectangle.Empty
@@ -303,11 +303,11 @@ Friend NotInheritable Class VelratoGuideTourTargetLease
 					Status = _menuTarget.Status
 					Return result
 				End If
-				Dim owner1 As Control = If(_step.OwnerControl = String.Empty, _context.Root, VelratoGuideTourTargets.FindControl(_context.Root, _step.OwnerControl))
+				Dim owner1 As Control = If(_step.OwnerControl = String.Empty, _context.Root, SilaGuideTourTargets.FindControl(_context.Root, _step.OwnerControl))
 				If owner1 Is Nothing Then
 					Status = "UnresolvedTarget" : Return Rectangle.Empty
 				End If
-				Dim bars As List(Of BarItem) = VelratoGuideTourTargets.NamedBars(owner1, TargetName())
+				Dim bars As List(Of BarItem) = SilaGuideTourTargets.NamedBars(owner1, TargetName())
 				' The item must still resolve by name to exactly the item found at construction.
 				If bars.Count <> 1 OrElse Not ReferenceEquals(bars(0), _bar) Then
 					Status = If(bars.Count > 1, "AmbiguousTarget", "UnresolvedTarget")
@@ -319,7 +319,7 @@ Friend NotInheritable Class VelratoGuideTourTargetLease
 					If link.Visible Then
 						' A link counts only if some of it shows inside the control and root.
 						' Exactly one such link is required.
-						Dim clippedLink As Rectangle = VelratoGuideTourTargets.Clip(_control, link.ScreenBounds, _context.Root)
+						Dim clippedLink As Rectangle = SilaGuideTourTargets.Clip(_control, link.ScreenBounds, _context.Root)
 						If Not clippedLink.IsEmpty Then visibleLinks.Add(link)
 					End If
 				Next
@@ -374,7 +374,7 @@ Friend NotInheritable Class VelratoGuideTourTargetLease
 				result = If(local.IsEmpty, Rectangle.Empty, _control.RectangleToScreen(local))
 		End Select
 		' Clipped to the control and root. An empty result triggers the single reveal attempt.
-		result = VelratoGuideTourTargets.Clip(_control, result, _context.Root)
+		result = SilaGuideTourTargets.Clip(_control, result, _context.Root)
 		If result.IsEmpty Then
 			Dim revealState As String = TryRevealOffscreen()
 			If revealState <> String.Empty Then

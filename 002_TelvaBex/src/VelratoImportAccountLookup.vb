@@ -42,7 +42,7 @@ Public NotInheritable Class VelratoImportAccountLookup
                         .TreeParentID = Convert.ToInt64(reader.GetValue(1), CultureInfo.InvariantCulture),
                         .TreeNum = Convert.ToString(reader.GetValue(2), CultureInfo.InvariantCulture).Trim(),
                         .TreeNumDoted = Convert.ToString(reader.GetValue(3), CultureInfo.InvariantCulture).Trim(),
-                        .TreeName = VelratoImportTextNormalizer.Clean(Convert.ToString(reader.GetValue(4), CultureInfo.InvariantCulture)),
+                        .TreeName = SilaImportTextNormalizer.Clean(Convert.ToString(reader.GetValue(4), CultureInfo.InvariantCulture)),
                         .TreeLevel = Convert.ToInt64(reader.GetValue(5), CultureInfo.InvariantCulture),
                         .TreeType = Convert.ToString(reader.GetValue(6), CultureInfo.InvariantCulture),
                         .IsMa = Convert.ToInt64(reader.GetValue(7), CultureInfo.InvariantCulture) <> 0,
@@ -82,8 +82,8 @@ Public NotInheritable Class VelratoImportAccountLookup
             If Not _byNumber.ContainsKey(key) Then _byNumber(key) = info
         Next
 
-        AddTo(_byName, VelratoImportTextNormalizer.KeyOf(info.TreeName), info)
-        AddTo(_byTolerant, VelratoImportTextNormalizer.TolerantKey(info.TreeName), info)
+        AddTo(_byName, SilaImportTextNormalizer.KeyOf(info.TreeName), info)
+        AddTo(_byTolerant, SilaImportTextNormalizer.TolerantKey(info.TreeName), info)
     End Sub
 
     Private Shared Sub AddTo(map As Dictionary(Of String, List(Of VelratoImportAccountInfo)),
@@ -102,7 +102,7 @@ Public NotInheritable Class VelratoImportAccountLookup
     ' لعدد خانات الحساب الأب).
     Private Shared Function NumberKeys(number As String) As List(Of String)
         Dim keys As New List(Of String)()
-        Dim key As String = VelratoImportValueParser.NormalizeDigits(VelratoImportTextNormalizer.Clean(number))
+        Dim key As String = VelratoImportValueParser.NormalizeDigits(SilaImportTextNormalizer.Clean(number))
         If key = "" Then Return keys
         keys.Add(key)
         ' Only all-digit numbers get a second key without leading zeros. "00120" gives "00120"
@@ -150,10 +150,10 @@ Public NotInheritable Class VelratoImportAccountLookup
     End Function
 
     Private Shared Function SameName(stored As String, typed As String) As Boolean
-        Return String.Equals(VelratoImportTextNormalizer.KeyOf(stored),
-                             VelratoImportTextNormalizer.KeyOf(typed)) _
-            OrElse String.Equals(VelratoImportTextNormalizer.TolerantKey(stored),
-                                 VelratoImportTextNormalizer.TolerantKey(typed))
+        Return String.Equals(SilaImportTextNormalizer.KeyOf(stored),
+                             SilaImportTextNormalizer.KeyOf(typed)) _
+            OrElse String.Equals(SilaImportTextNormalizer.TolerantKey(stored),
+                                 SilaImportTextNormalizer.TolerantKey(typed))
     End Function
 
     ''' <summary>هل الحساب ابنٌ (مباشر أو غير مباشر) للحساب المحدد؟</summary>
@@ -184,14 +184,14 @@ Public NotInheritable Class VelratoImportAccountLookup
                             Optional scopeID As Long = 0) As VelratoImportAccountResolution
         Dim result As New VelratoImportAccountResolution()
 
-        Dim clean As String = VelratoImportTextNormalizer.Clean(text)
+        Dim clean As String = SilaImportTextNormalizer.Clean(text)
         ' مصدر الاسم المستقل: وصفٌ حرّ لا يُعترض عليه، ولا يحلّ مقام رقم
         ' معلومٍ غير مطابق للاسم.
-        Dim extra As String = VelratoImportTextNormalizer.Clean(nameText)
+        Dim extra As String = SilaImportTextNormalizer.Clean(nameText)
 
         Dim num As String = ""
         Dim nm As String = ""
-        If Not VelratoImportTextNormalizer.SplitNumberAndName(clean, num, nm) Then
+        If Not SilaImportTextNormalizer.SplitNumberAndName(clean, num, nm) Then
             ' When the text does not split into number and name, all of it becomes the number
             ' or all of it becomes the name.
             If LooksLikeNumber(clean) Then
@@ -205,7 +205,7 @@ Public NotInheritable Class VelratoImportAccountLookup
         If extra <> "" Then
             Dim en As String = ""
             Dim em As String = ""
-            If VelratoImportTextNormalizer.SplitNumberAndName(extra, en, em) Then
+            If SilaImportTextNormalizer.SplitNumberAndName(extra, en, em) Then
                 If num = "" Then num = en
                 If nm = "" Then nm = em
             ElseIf nm = "" Then
@@ -279,7 +279,7 @@ Public NotInheritable Class VelratoImportAccountLookup
                 ' There is no exact match inside the scope. A tolerant match is accepted only
                 ' if it is unique inside the scope, and Tolerant flags it for a warning.
                 Dim tol As List(Of VelratoImportAccountInfo) = Nothing
-                If _byTolerant.TryGetValue(VelratoImportTextNormalizer.TolerantKey(nm), tol) Then
+                If _byTolerant.TryGetValue(SilaImportTextNormalizer.TolerantKey(nm), tol) Then
                     Dim scopedTol = tol.Where(Function(a) IsUnder(a, scopeID)).ToList()
                     If scopedTol.Count = 1 Then
                         result.Account = scopedTol(0)
@@ -292,7 +292,7 @@ Public NotInheritable Class VelratoImportAccountLookup
                 If outside IsNot Nothing Then result.Suggestion = outside.Display
                 ' غياب حسابٍ تحت القسم بهذا الاسم: مقترحٌ من أبناء القسم
                 ' المباشرين إن وُجد اسمٌ قريب.
-                Dim candidates = VelratoImportSimilarity.Suggest(nm,
+                Dim candidates = SilaImportSimilarity.Suggest(nm,
                     _byID.Values.Where(Function(a) a.TreeParentID = scopeID).Select(Function(a) a.TreeName), 1)
                 If candidates.Count > 0 Then
                     ' The suggested name is mapped back to an account and restricted to the
@@ -317,14 +317,14 @@ Public NotInheritable Class VelratoImportAccountLookup
         Dim tolerantMatches As List(Of VelratoImportAccountInfo) = Nothing
         ' A tolerant key shared by two or more accounts is not accepted, and nothing is
         ' suggested from it at this point.
-        If _byTolerant.TryGetValue(VelratoImportTextNormalizer.TolerantKey(nm), tolerantMatches) AndAlso tolerantMatches.Count = 1 Then
+        If _byTolerant.TryGetValue(SilaImportTextNormalizer.TolerantKey(nm), tolerantMatches) AndAlso tolerantMatches.Count = 1 Then
             result.Account = tolerantMatches(0)
             result.Tolerant = True
             Return result
         End If
 
         ' لا حساب بهذا الاسم وخارج أيّ قسم: مقترح المطابقة.
-        Dim suggestions = VelratoImportSimilarity.Suggest(nm,
+        Dim suggestions = SilaImportSimilarity.Suggest(nm,
             _byName.Values.SelectMany(Function(bucket) bucket).Select(Function(a) a.TreeName), 1)
         If suggestions.Count > 0 Then
             Dim named = ByExactName(suggestions(0))
@@ -337,7 +337,7 @@ Public NotInheritable Class VelratoImportAccountLookup
 
     Private Function ByExactName(name As String) As List(Of VelratoImportAccountInfo)
         Dim bucket As List(Of VelratoImportAccountInfo) = Nothing
-        If _byName.TryGetValue(VelratoImportTextNormalizer.KeyOf(name), bucket) Then Return bucket
+        If _byName.TryGetValue(SilaImportTextNormalizer.KeyOf(name), bucket) Then Return bucket
         Return New List(Of VelratoImportAccountInfo)()
     End Function
 
@@ -347,7 +347,7 @@ Public NotInheritable Class VelratoImportAccountLookup
     ''' ولا تعديل رُتَب.
     ''' </summary>
     Public Function InferParent(typedNumber As String) As VelratoImportAccountInfo
-        Dim number As String = VelratoImportValueParser.NormalizeDigits(VelratoImportTextNormalizer.Clean(typedNumber))
+        Dim number As String = VelratoImportValueParser.NormalizeDigits(SilaImportTextNormalizer.Clean(typedNumber))
         If number = "" Then Return Nothing
         Dim parentNumber As String = SilaTreeNumbering.LongestPrefixParent(number, _byID.Values.Select(Function(a) a.TreeNum))
         If parentNumber = "" Then Return Nothing
@@ -356,7 +356,7 @@ Public NotInheritable Class VelratoImportAccountLookup
 
     ''' <summary>هل يصمد الرقم المكتوب فعلاً (نظامياً وغير مشغول)؟</summary>
     Public Function CanKeepNumber(typedNumber As String, parent As VelratoImportAccountInfo) As Boolean
-        Dim number As String = VelratoImportValueParser.NormalizeDigits(VelratoImportTextNormalizer.Clean(typedNumber))
+        Dim number As String = VelratoImportValueParser.NormalizeDigits(SilaImportTextNormalizer.Clean(typedNumber))
         ' Numbers that are not all digits or are all zeros are rejected, so "0000" can never
         ' be kept.
         If number = "" OrElse Not number.All(Function(ch) Char.IsDigit(ch)) _
@@ -375,7 +375,7 @@ Public NotInheritable Class VelratoImportAccountLookup
     Public Function PermissionFor(parentID As Long, context As VelratoImportHostContext) As String
         Dim partyType As String = ""
         ' A control account takes its party-type permission before any ancestor is checked.
-        If IsControl(parentID, partyType) Then Return VelratoSubLedgerControlService.PartyTypePermission(partyType)
+        If IsControl(parentID, partyType) Then Return SilaSubLedgerControlService.PartyTypePermission(partyType)
         Dim current = ById(parentID)
         Dim guard As Integer = 0
         ' The nearest account listed in AccountTypeRoots wins, starting with parentID itself.
@@ -401,7 +401,7 @@ Public NotInheritable Class VelratoImportAccountLookup
     Public Shared Function ProposalKey(parentID As Long, name As String) As String
         ' The typed number is left out, so the same name under the same parent gives one key.
         ' Example: parent 15 gives "A|15|" followed by the normalized name.
-        Return "A|" + parentID.ToString(CultureInfo.InvariantCulture) + "|" + VelratoImportTextNormalizer.KeyOf(name)
+        Return "A|" + parentID.ToString(CultureInfo.InvariantCulture) + "|" + SilaImportTextNormalizer.KeyOf(name)
     End Function
 
     ''' <summary>هل يصلح الحساب الرئيسي أباً لحساب جديد؟ يعيد نصّ المشكلة أو "".</summary>
@@ -442,7 +442,7 @@ Public NotInheritable Class VelratoImportAccountLookup
             If problem <> "" Then Throw New InvalidOperationException(problem + " (" + parent.Display + ")")
 
             Dim number As SilaTreeNumbering.Result
-            Dim typedNum As String = VelratoImportValueParser.NormalizeDigits(VelratoImportTextNormalizer.Clean(proposal.TypedNumber))
+            Dim typedNum As String = VelratoImportValueParser.NormalizeDigits(SilaImportTextNormalizer.Clean(proposal.TypedNumber))
             ' A typed number is kept only if it sits under the parent and is free in both the
             ' snapshot and the database. Example: parent "12" and typed "1205" give TreeNum
             ' "1205" and TreeNumDoted "12-05".

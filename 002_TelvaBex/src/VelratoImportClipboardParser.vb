@@ -110,7 +110,7 @@ Public NotInheritable Class VelratoImportClipboardParser
     Public Shared Function IsBlankRow(cells() As String) As Boolean
         If cells Is Nothing Then Return True
         For Each cell As String In cells
-            If VelratoImportTextNormalizer.Clean(cell) <> "" Then Return False
+            If SilaImportTextNormalizer.Clean(cell) <> "" Then Return False
         Next
         Return True
     End Function

@@ -10,7 +10,7 @@ Friend NotInheritable Class VelratoImportDocumentReferences
     Public ReadOnly WorkOrders As New List(Of Tuple(Of Long, String, Integer))
 
     Public Sub New(ByVal connection As SqlConnection, ByVal transaction As SqlTransaction)
-        Me.Currencies = VelratoImportNewItemSupport.LoadCurrencies(connection, transaction)
+        Me.Currencies = SilaImportNewItemSupport.LoadCurrencies(connection, transaction)
         ' Null rates become 0 and null names become empty. A repeated CurrID keeps the last
         ' row read.
         Using cmd = New SqlCommand("SELECT CurrID,ISNULL(CurrSarf,0),ISNULL(CurrName,N'') FROM dbo.TblCurrency WHERE ISNULL(Del,0)<>1", connection, transaction), rd = cmd.ExecuteReader()
@@ -49,7 +49,7 @@ Friend NotInheritable Class VelratoImportDocumentReferences
     End Sub
 
     Private Shared Function SameText(ByVal left As String, ByVal right As String) As Boolean
-        Return VelratoImportTextNormalizer.KeyOf(left) = VelratoImportTextNormalizer.KeyOf(right)
+        Return SilaImportTextNormalizer.KeyOf(left) = SilaImportTextNormalizer.KeyOf(right)
     End Function
 
     ''' <summary>
@@ -58,12 +58,12 @@ Friend NotInheritable Class VelratoImportDocumentReferences
     ''' items. Empty, unknown or ambiguous text returns 0.
     ''' </summary>
     Private Shared Function ById(Of T)(ByVal items As IEnumerable(Of T), ByVal idOf As Func(Of T, Long), ByVal namesOf As Func(Of T, IEnumerable(Of String)), ByVal text As String) As Long
-        Dim value As String = VelratoImportTextNormalizer.Clean(text)
+        Dim value As String = SilaImportTextNormalizer.Clean(text)
         If value = "" Then Return 0
         Dim code As String = Nothing
         Dim name As String = Nothing
         Dim parsedID As Long
-        If VelratoImportTextNormalizer.SplitNumberAndName(value, code, name) AndAlso Long.TryParse(code, parsedID) AndAlso items.Any(Function(i) idOf(i) = parsedID) Then Return parsedID
+        If SilaImportTextNormalizer.SplitNumberAndName(value, code, name) AndAlso Long.TryParse(code, parsedID) AndAlso items.Any(Function(i) idOf(i) = parsedID) Then Return parsedID
         If VelratoImportValueParser.TryParseInteger(value, parsedID) AndAlso items.Any(Function(i) idOf(i) = parsedID) Then Return parsedID
         ' Distinct collapses a record matching on several names to one ID. Two different
         ' records sharing a name give 0, not a guess.
@@ -94,7 +94,7 @@ Friend NotInheritable Class VelratoImportDocumentReferences
     End Function
 
     Public Function Suggest(ByVal names As IEnumerable(Of String), ByVal text As String) As String
-        Dim matches = VelratoImportSimilarity.Suggest(VelratoImportTextNormalizer.Clean(text), names, 1)
+        Dim matches = SilaImportSimilarity.Suggest(SilaImportTextNormalizer.Clean(text), names, 1)
         ' Returns an empty string when nothing is similar enough, so callers need no null
         ' check.
         Return If(matches.Count = 0, "", matches(0))

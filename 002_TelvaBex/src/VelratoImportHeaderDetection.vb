@@ -41,7 +41,7 @@ Public NotInheritable Class VelratoImportHeaderDetection
                 ' Headerless tables and columns beyond the header array never trigger review. A
                 ' blank header likewise counts as nothing to lose.
                 If HasHeader AndAlso col < SourceHeaders.Length _
-                    AndAlso VelratoImportTextNormalizer.Clean(SourceHeaders(col)) <> "" Then
+                    AndAlso SilaImportTextNormalizer.Clean(SourceHeaders(col)) <> "" Then
                     Return True
                 End If
             Next

@@ -77,7 +77,7 @@ Public NotInheritable Class VelratoImportValueParser
     Public Shared Function TryParseDecimal(value As String, ByRef result As Decimal) As Boolean
         result = 0D
         ' Spaces are stripped after cleaning, so "1 234" parses as 1234.
-        Dim text As String = NormalizeDigits(VelratoImportTextNormalizer.Clean(value)).Replace(" ", "")
+        Dim text As String = NormalizeDigits(SilaImportTextNormalizer.Clean(value)).Replace(" ", "")
         If text = "" Then Return False
 
         ' Currency is removed before sign handling, so "(120 LYD)" still reaches the parentheses
@@ -138,7 +138,7 @@ Public NotInheritable Class VelratoImportValueParser
     ''' </summary>
     Public Shared Function TryParseDate(value As String, preferredFormat As String, ByRef result As Date) As Boolean
         result = Date.MinValue
-        Dim text As String = NormalizeDigits(VelratoImportTextNormalizer.Clean(value))
+        Dim text As String = NormalizeDigits(SilaImportTextNormalizer.Clean(value))
         If text = "" Then Return False
 
         Dim formats As New List(Of String)
@@ -190,7 +190,7 @@ Public NotInheritable Class VelratoImportValueParser
     ''' </summary>
     Public Shared Function TryParseYesNo(value As String, ByRef result As Boolean) As Boolean
         result = False
-        Dim text As String = NormalizeDigits(VelratoImportTextNormalizer.Clean(value))
+        Dim text As String = NormalizeDigits(SilaImportTextNormalizer.Clean(value))
         If text = "" Then Return False
         ' Matching happens after digit folding and ignores case, so "١" and "YES" both count as
         ' yes.
@@ -212,7 +212,7 @@ Public NotInheritable Class VelratoImportValueParser
         If String.IsNullOrEmpty(value) Then Return result
         Dim seen As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         For Each part As String In value.Split(ListSeparators, StringSplitOptions.None)
-            Dim item As String = VelratoImportTextNormalizer.Clean(part)
+            Dim item As String = SilaImportTextNormalizer.Clean(part)
             ' Empty pieces from adjacent separators are skipped. Duplicates compare
             ' case-insensitively, and the first spelling is kept.
             If item <> "" AndAlso seen.Add(item) Then result.Add(item)

@@ -17,7 +17,7 @@ Public NotInheritable Class VelratoInactiveAccountsReportService
         Dim q As String = If(userText, "").Trim()
         If q = "" Then Return False
 
-        Dim normalized As String = VelratoAccountingInsightService.Normalize(q)
+        Dim normalized As String = SilaAccountingInsightService.Normalize(q)
         Dim isInactive As Boolean = LooksLikeInactiveAccountsRequest(normalized)
         ' An unmoved phrase wins. Active is tested only when no unmoved phrase matched, so the two
         ' flags are never both True.
@@ -31,7 +31,7 @@ Public NotInheritable Class VelratoInactiveAccountsReportService
             Return True
         End If
 
-        Dim parentResolution As SilaEntityResolutionResult = VelratoTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = parentText}, "account", logContext)
+        Dim parentResolution As SilaEntityResolutionResult = SilaTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = parentText}, "account", logContext)
         If parentResolution Is Nothing OrElse Not parentResolution.IsResolved Then
             ' An unresolved parent is reported as a success that carries the suggestion text and a
             ' row count of 0. It is not reported as a failure.
@@ -40,7 +40,7 @@ Public NotInheritable Class VelratoInactiveAccountsReportService
         End If
 
         Dim parentRef As VelratoEntityRef = parentResolution.ResolvedEntity
-        Dim range As VelratoPlanDateRange = VelratoAccountingInsightService.ResolveDateRange(q, logContext)
+        Dim range As VelratoPlanDateRange = SilaAccountingInsightService.ResolveDateRange(q, logContext)
         If range Is Nothing OrElse String.IsNullOrWhiteSpace(range.From) OrElse String.IsNullOrWhiteSpace(range.To) Then
             result = SilaProcessResult.CreateFailure("ما الفترة المطلوبة؟ اكتب مثلاً: حسابات " & parentText & " التي لم تتحرك في شهر 4.", "")
             Return True
@@ -86,7 +86,7 @@ Public NotInheritable Class VelratoInactiveAccountsReportService
         text = System.Text.RegularExpressions.Regex.Replace(text, "^\s*(حسابات|الحسابات|حسابات\s+ال|الحسابات\s+ال)\s+", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.CultureInvariant)
         text = text.Trim(" "c, ":"c, "-"c, "،"c, ","c, "."c)
 
-        Dim norm As String = VelratoAccountingInsightService.Normalize(text)
+        Dim norm As String = SilaAccountingInsightService.Normalize(text)
         ' Customers are looked up under the parent account named "مدينون النشاط", not under a
         ' literal "العملاء".
         If norm = "العملاء" OrElse norm = "عملاء" Then Return "مدينون النشاط"
@@ -102,14 +102,14 @@ Public NotInheritable Class VelratoInactiveAccountsReportService
         Dim parentName As String = If(parent.Name, "").Trim()
         Dim parentCode As String = If(parent.Code, "").Trim()
 
-        Dim qaidNotDeletedJoined As String = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaid", "q", "Del")
-        Dim noNotDeletedJoined As String = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaidNo", "n", "Del")
-        Dim qaidNotDeletedInner As String = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaid", "qi", "Del")
-        Dim noNotDeletedInner As String = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaidNo", "ni", "Del")
-        Dim treeNotDeleted As String = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblTree", "t", "Del")
-        Dim treeNotDeletedChild As String = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblTree", "c", "Del")
-        Dim treeNotDeletedChildCheck As String = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblTree", "ch", "Del")
-        Dim visibilityCondition As String = VelratoPermissionService.BuildCurrentTreeVisibilityCondition("la", logContext)
+        Dim qaidNotDeletedJoined As String = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaid", "q", "Del")
+        Dim noNotDeletedJoined As String = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaidNo", "n", "Del")
+        Dim qaidNotDeletedInner As String = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaid", "qi", "Del")
+        Dim noNotDeletedInner As String = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaidNo", "ni", "Del")
+        Dim treeNotDeleted As String = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblTree", "t", "Del")
+        Dim treeNotDeletedChild As String = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblTree", "c", "Del")
+        Dim treeNotDeletedChildCheck As String = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblTree", "ch", "Del")
+        Dim visibilityCondition As String = SilaPermissionService.BuildCurrentTreeVisibilityCondition("la", logContext)
         ' When there is no visibility condition, nothing is added and every leaf under the parent
         ' is eligible.
         Dim visibilitySql As String = If(String.IsNullOrWhiteSpace(visibilityCondition), "", "  AND " & visibilityCondition & Environment.NewLine)
@@ -227,7 +227,7 @@ WHERE " & movementCondition & "
 OPTION (MAXRECURSION 32)"
 
         ' The same label tags both the guarded query and the result.
-        Dim dt As DataTable = VelratoReadOnlySqlGuard.ExecuteSelect(sql, parameters, logContext, If(active, "accounts_with_movement", "inactive_accounts"))
+        Dim dt As DataTable = SilaReadOnlySqlGuard.ExecuteSelect(sql, parameters, logContext, If(active, "accounts_with_movement", "inactive_accounts"))
         Return SilaProcessResult.CreateSuccess(BuildMessage(parentCode, parentName, range, dt, active), sql, If(dt Is Nothing, 0, dt.Rows.Count), If(active, "accounts_with_movement", "inactive_accounts"), "", "", "", "application/pdf")
     End Function
 

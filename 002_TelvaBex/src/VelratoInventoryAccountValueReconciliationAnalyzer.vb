@@ -21,7 +21,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
         Dim text = If(userText, "").Trim()
         If text = "" Then Return False
 
-        Dim normalized = VelratoAccountingInsightService.Normalize(text)
+        Dim normalized = SilaAccountingInsightService.Normalize(text)
 
         If Not LooksLikeRequest(normalized) Then
             Return False
@@ -97,7 +97,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
 
         ' Resolution failure, including Nothing, returns the suggestions message without running
         ' any query.
-        Dim accountResolution = VelratoTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = accountText}, "account", logContext)
+        Dim accountResolution = SilaTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = accountText}, "account", logContext)
         If accountResolution Is Nothing OrElse Not accountResolution.IsResolved Then
             Return SilaProcessResult.CreateFailure(BuildAccountResolutionMessage(accountText, accountResolution), "")
         End If
@@ -137,7 +137,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
         ' An export failure is swallowed so the chat reply is still sent, just without an
         ' attachment.
         Try
-            exportResult = VelratoPdfResultExporter.Export(report, logContext)
+            exportResult = SilaPdfResultExporter.Export(report, logContext)
         Catch ex As Exception
         End Try
 
@@ -192,8 +192,8 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
             New SqlParameter("@inventory_account_id", SqlDbType.Int) With {.Value = inventoryAccountId}
         }
 
-        Dim qaidLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaid", "q", "Del")
-        Dim qaidNoLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaidNo", "n", "Del")
+        Dim qaidLivePredicate = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaid", "q", "Del")
+        Dim qaidNoLivePredicate = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaidNo", "n", "Del")
         Dim treeDeletedPredicate = BuildOptionalTreePredicate("child")
 
         ' The anchor row is taken without the tree predicate, so the requested account is always
@@ -225,7 +225,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
             "  AND ISNULL(q.DocumentWait,0) <> 1" & vbCrLf &
             "  AND ISNULL(n.DocumentWait,0) <> 1"
 
-        Return FirstRow(VelratoReadOnlySqlGuard.ExecuteSelect(sql, parameters, logContext, "inventory_account_balance"))
+        Return FirstRow(SilaReadOnlySqlGuard.ExecuteSelect(sql, parameters, logContext, "inventory_account_balance"))
     End Function
 
     ''' <summary>
@@ -235,9 +235,9 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     ''' below.
     ''' </summary>
     Private Shared Function LoadWarehouseInventorySummary(logContext As SilaAiLogContext) As DataRow
-        Dim itemLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del")
-        Dim storeLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblStore", "st", "Del")
-        Dim storeItemLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblStoreItem", "si", "Del")
+        Dim itemLivePredicate = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del")
+        Dim storeLivePredicate = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblStore", "st", "Del")
+        Dim storeItemLivePredicate = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblStoreItem", "si", "Del")
 
         Dim sql =
             "SELECT" & vbCrLf &
@@ -255,7 +255,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
             "  AND " & storeLivePredicate & vbCrLf &
             "  AND " & storeItemLivePredicate
 
-        Return FirstRow(VelratoReadOnlySqlGuard.ExecuteSelect(sql, New List(Of SqlParameter)(), logContext, "warehouse_inventory_value_summary"))
+        Return FirstRow(SilaReadOnlySqlGuard.ExecuteSelect(sql, New List(Of SqlParameter)(), logContext, "warehouse_inventory_value_summary"))
     End Function
 
     ''' <summary>
@@ -283,7 +283,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
             "JOIN TblItem i WITH (NOLOCK) ON i.ItemID = h.ItemID" & vbCrLf &
             "WHERE " & whereSql
 
-        Return FirstRow(VelratoReadOnlySqlGuard.ExecuteSelect(sql, New List(Of SqlParameter)(), logContext, "inventory_movement_computed_value_summary"))
+        Return FirstRow(SilaReadOnlySqlGuard.ExecuteSelect(sql, New List(Of SqlParameter)(), logContext, "inventory_movement_computed_value_summary"))
     End Function
 
     ''' <summary>
@@ -296,7 +296,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
         Dim costExpression = BuildMovementCostExpression()
         Dim conditions = BuildMovementValueConditions(logContext)
         Dim whereSql = String.Join(" AND ", conditions.ToArray())
-        Dim storeLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblStore", "st", "Del")
+        Dim storeLivePredicate = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblStore", "st", "Del")
 
         ' TOP 100 ordered by absolute value keeps large negative stores. With more than 100
         ' groups, the listed StoreValue figures no longer add up to the movement total.
@@ -318,7 +318,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
             "GROUP BY st.StoreID, st.StoreName" & vbCrLf &
             "ORDER BY ABS(SUM((" & signedQtySql & ") * " & costExpression & ")) DESC, st.StoreName"
 
-        Return If(VelratoReadOnlySqlGuard.ExecuteSelect(sql, New List(Of SqlParameter)(), logContext, "inventory_value_by_store"),
+        Return If(SilaReadOnlySqlGuard.ExecuteSelect(sql, New List(Of SqlParameter)(), logContext, "inventory_value_by_store"),
                   New DataTable())
     End Function
 
@@ -327,9 +327,9 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     ''' balance takes precedence over zero cost.
     ''' </summary>
     Private Shared Function LoadTopInventoryItems(logContext As SilaAiLogContext) As DataTable
-        Dim itemLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del")
-        Dim storeLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblStore", "st", "Del")
-        Dim storeItemLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblStoreItem", "si", "Del")
+        Dim itemLivePredicate = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del")
+        Dim storeLivePredicate = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblStore", "st", "Del")
+        Dim storeItemLivePredicate = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblStoreItem", "si", "Del")
 
         Dim sql =
             "SELECT TOP 100" & vbCrLf &
@@ -354,7 +354,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
             "  AND ISNULL(si.StoreMelsavel,0) <> 0" & vbCrLf &
             "ORDER BY ABS(ISNULL(si.StoreMelsavel,0) * ISNULL(i.ItemCost,0)) DESC, i.ItemName, st.StoreName"
 
-        Return VelratoReadOnlySqlGuard.ExecuteSelect(sql, New List(Of SqlParameter)(), logContext, "top_inventory_value_items")
+        Return SilaReadOnlySqlGuard.ExecuteSelect(sql, New List(Of SqlParameter)(), logContext, "top_inventory_value_items")
     End Function
 
     ''' <summary>
@@ -362,9 +362,9 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     ''' condition first so such rows get the joint label rather than just the negative one.
     ''' </summary>
     Private Shared Function LoadRiskInventoryItems(logContext As SilaAiLogContext) As DataTable
-        Dim itemLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del")
-        Dim storeLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblStore", "st", "Del")
-        Dim storeItemLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblStoreItem", "si", "Del")
+        Dim itemLivePredicate = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del")
+        Dim storeLivePredicate = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblStore", "st", "Del")
+        Dim storeItemLivePredicate = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblStoreItem", "si", "Del")
 
         Dim sql =
             "SELECT TOP 100" & vbCrLf &
@@ -393,7 +393,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
             "  )" & vbCrLf &
             "ORDER BY ABS(ISNULL(si.StoreMelsavel,0) * ISNULL(i.ItemCost,0)) DESC, i.ItemName, st.StoreName"
 
-        Return If(VelratoReadOnlySqlGuard.ExecuteSelect(sql, New List(Of SqlParameter)(), logContext, "inventory_value_risk_items"),
+        Return If(SilaReadOnlySqlGuard.ExecuteSelect(sql, New List(Of SqlParameter)(), logContext, "inventory_value_risk_items"),
                   New DataTable())
     End Function
 
@@ -408,8 +408,8 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
             New SqlParameter("@inventory_account_id", SqlDbType.Int) With {.Value = inventoryAccountId}
         }
 
-        Dim qaidLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaid", "q", "Del")
-        Dim qaidNoLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaidNo", "n", "Del")
+        Dim qaidLivePredicate = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaid", "q", "Del")
+        Dim qaidNoLivePredicate = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaidNo", "n", "Del")
         Dim treeDeletedPredicate = BuildOptionalTreePredicate("child")
 
         Dim sql =
@@ -444,7 +444,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
             "  AND ISNULL(n.DocumentWait,0) <> 1" & vbCrLf &
             "ORDER BY n.DocumentDate DESC, q.QaidID DESC"
 
-        Return VelratoReadOnlySqlGuard.ExecuteSelect(sql, parameters, logContext, "inventory_account_qaid_rows")
+        Return SilaReadOnlySqlGuard.ExecuteSelect(sql, parameters, logContext, "inventory_account_qaid_rows")
     End Function
 
     ''' <summary>
@@ -462,8 +462,8 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
         Dim costExpression = BuildMovementCostExpression()
         Dim conditions = BuildMovementValueConditions(logContext)
         Dim whereSql = String.Join(" AND ", conditions.ToArray())
-        Dim qaidLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaid", "q", "Del")
-        Dim qaidNoLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaidNo", "n", "Del")
+        Dim qaidLivePredicate = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaid", "q", "Del")
+        Dim qaidNoLivePredicate = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaidNo", "n", "Del")
         Dim treeDeletedPredicate = BuildOptionalTreePredicate("child")
 
         Dim sql =
@@ -532,7 +532,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
             "   OR (ISNULL(sm.QaidID,0) <> 0 AND ABS(sm.StockValue - ISNULL(qa.QaidValue,0)) > 0.001)" & vbCrLf &
             "ORDER BY ABS(sm.StockValue - ISNULL(qa.QaidValue,0)) DESC, sm.DocumentDate DESC, sm.FatoraID DESC"
 
-        Return If(VelratoReadOnlySqlGuard.ExecuteSelect(sql, parameters, logContext, "inventory_movement_qaid_differences"),
+        Return If(SilaReadOnlySqlGuard.ExecuteSelect(sql, parameters, logContext, "inventory_movement_qaid_differences"),
                   New DataTable())
     End Function
 
@@ -637,16 +637,16 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     ''' at the same position.
     ''' </summary>
     Private Shared Sub AddColumns(report As SilaGenericTableReport)
-        report.Columns.Add(New VelratoGenericTableColumn With {.FieldName = "SectionName", .Caption = "القسم", .Alignment = "right", .Width = 145})
-        report.Columns.Add(New VelratoGenericTableColumn With {.FieldName = "ItemName", .Caption = "البند", .Alignment = "right", .Width = 190})
-        report.Columns.Add(New VelratoGenericTableColumn With {.FieldName = "DocumentDate", .Caption = "التاريخ", .Alignment = "center", .Width = 80})
-        report.Columns.Add(New VelratoGenericTableColumn With {.FieldName = "Reference", .Caption = "المرجع", .Alignment = "center", .Width = 90})
-        report.Columns.Add(New VelratoGenericTableColumn With {.FieldName = "SourceName", .Caption = "المصدر / المخزن", .Alignment = "right", .Width = 160})
-        report.Columns.Add(New VelratoGenericTableColumn With {.FieldName = "Debit", .Caption = "مدين", .Alignment = "right", .Width = 90})
-        report.Columns.Add(New VelratoGenericTableColumn With {.FieldName = "Credit", .Caption = "دائن", .Alignment = "right", .Width = 90})
-        report.Columns.Add(New VelratoGenericTableColumn With {.FieldName = "Quantity", .Caption = "عدد / تكلفة", .Alignment = "right", .Width = 90})
-        report.Columns.Add(New VelratoGenericTableColumn With {.FieldName = "Amount", .Caption = "قيمة", .Alignment = "right", .Width = 105})
-        report.Columns.Add(New VelratoGenericTableColumn With {.FieldName = "Note", .Caption = "ملاحظة / توصية", .Alignment = "right", .Width = 240})
+        report.Columns.Add(New SilaGenericTableColumn With {.FieldName = "SectionName", .Caption = "القسم", .Alignment = "right", .Width = 145})
+        report.Columns.Add(New SilaGenericTableColumn With {.FieldName = "ItemName", .Caption = "البند", .Alignment = "right", .Width = 190})
+        report.Columns.Add(New SilaGenericTableColumn With {.FieldName = "DocumentDate", .Caption = "التاريخ", .Alignment = "center", .Width = 80})
+        report.Columns.Add(New SilaGenericTableColumn With {.FieldName = "Reference", .Caption = "المرجع", .Alignment = "center", .Width = 90})
+        report.Columns.Add(New SilaGenericTableColumn With {.FieldName = "SourceName", .Caption = "المصدر / المخزن", .Alignment = "right", .Width = 160})
+        report.Columns.Add(New SilaGenericTableColumn With {.FieldName = "Debit", .Caption = "مدين", .Alignment = "right", .Width = 90})
+        report.Columns.Add(New SilaGenericTableColumn With {.FieldName = "Credit", .Caption = "دائن", .Alignment = "right", .Width = 90})
+        report.Columns.Add(New SilaGenericTableColumn With {.FieldName = "Quantity", .Caption = "عدد / تكلفة", .Alignment = "right", .Width = 90})
+        report.Columns.Add(New SilaGenericTableColumn With {.FieldName = "Amount", .Caption = "قيمة", .Alignment = "right", .Width = 105})
+        report.Columns.Add(New SilaGenericTableColumn With {.FieldName = "Note", .Caption = "ملاحظة / توصية", .Alignment = "right", .Width = 240})
     End Sub
 
     ''' <summary>
@@ -720,7 +720,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     ''' turns that back into "المخزون السلعي". The result is never empty.
     ''' </summary>
     Private Shared Function ExtractInventoryAccountText(userText As String) As String
-        Dim text = VelratoDateRangeResolver.StripDateExpressions(If(userText, ""))
+        Dim text = SilaDateRangeResolver.StripDateExpressions(If(userText, ""))
 
         Dim match = Regex.Match(
             text,
@@ -732,7 +732,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
             If candidate <> "" Then Return candidate
         End If
 
-        Dim normalized = VelratoAccountingInsightService.Normalize(text)
+        Dim normalized = SilaAccountingInsightService.Normalize(text)
         If normalized.Contains("المخزون السلعي") Then Return "المخزون السلعي"
         If normalized.Contains("حساب المخزون") Then Return "المخزون"
 
@@ -764,8 +764,8 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     ''' </summary>
     Private Shared Function BuildMovementValueConditions(logContext As SilaAiLogContext) As List(Of String)
         Dim conditions As New List(Of String) From {
-            VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblFatora", "f", "Del"),
-            VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del"),
+            SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblFatora", "f", "Del"),
+            SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del"),
             "ISNULL(f.DocumentWait, 0) <> 1",
             BuildOptionalStopHarakaPredicate("s"),
             BuildOptionalHideRowPredicate("h"),
@@ -773,7 +773,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
             "s.DocumentType NOT IN (" & VelratoInventoryMovementSemantics.GetExcludedDocumentTypesSqlList() & ")"
         }
 
-        Dim permissionSql = VelratoPermissionService.BuildCurrentSheetPermissionCondition("f.DocumentType", logContext, "inventory_account_value_reconciliation")
+        Dim permissionSql = SilaPermissionService.BuildCurrentSheetPermissionCondition("f.DocumentType", logContext, "inventory_account_value_reconciliation")
         If permissionSql <> "" Then conditions.Add(permissionSql)
 
         Return conditions
@@ -785,7 +785,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     ''' the current item cost is always used.
     ''' </summary>
     Private Shared Function BuildMovementCostExpression() As String
-        If VelratoRuntimeSchemaInspector.HasDatabaseColumn("TblFatoraHaraka", "ItemCost") Then
+        If SilaRuntimeSchemaInspector.HasDatabaseColumn("TblFatoraHaraka", "ItemCost") Then
             Return "ISNULL(NULLIF(h.ItemCost,0), ISNULL(i.ItemCost,0))"
         End If
 
@@ -797,7 +797,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     ''' condition list stays valid SQL.
     ''' </summary>
     Private Shared Function BuildOptionalStopHarakaPredicate(aliasName As String) As String
-        If VelratoRuntimeSchemaInspector.HasDatabaseColumn("TblSheet", "StopFatoraHaraka") Then
+        If SilaRuntimeSchemaInspector.HasDatabaseColumn("TblSheet", "StopFatoraHaraka") Then
             Return "ISNULL(" & aliasName & ".StopFatoraHaraka,0) <> 1"
         End If
 
@@ -809,8 +809,8 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     ''' there is still counted.
     ''' </summary>
     Private Shared Function BuildOptionalHideRowPredicate(aliasName As String) As String
-        If VelratoRuntimeSchemaInspector.HasDatabaseColumn("TblFatoraHaraka", "HideRow") Then
-            If VelratoRuntimeSchemaInspector.HasDatabaseColumn("TblFatoraHaraka", "WasteOfIDNumber") Then
+        If SilaRuntimeSchemaInspector.HasDatabaseColumn("TblFatoraHaraka", "HideRow") Then
+            If SilaRuntimeSchemaInspector.HasDatabaseColumn("TblFatoraHaraka", "WasteOfIDNumber") Then
                 Return "(ISNULL(" & aliasName & ".HideRow,0) = 0 OR " & aliasName & ".WasteOfIDNumber IS NOT NULL)"
             End If
 
@@ -821,7 +821,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     End Function
 
     Private Shared Function BuildOptionalItemTypePredicate(aliasName As String) As String
-        If VelratoRuntimeSchemaInspector.HasDatabaseColumn("TblItem", "ItemType") Then
+        If SilaRuntimeSchemaInspector.HasDatabaseColumn("TblItem", "ItemType") Then
             Return "ISNULL(" & aliasName & ".ItemType,0) <> 1"
         End If
 
@@ -864,11 +864,11 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
         Dim prefix = If(aliasName, "").Trim()
         If prefix = "" Then prefix = "t"
 
-        If VelratoRuntimeSchemaInspector.HasDatabaseColumn("TblTree", "Del") Then
+        If SilaRuntimeSchemaInspector.HasDatabaseColumn("TblTree", "Del") Then
             Return "ISNULL(" & prefix & ".Del,0) <> 1"
         End If
 
-        If VelratoRuntimeSchemaInspector.HasDatabaseColumn("TblTree", "HideTree") Then
+        If SilaRuntimeSchemaInspector.HasDatabaseColumn("TblTree", "HideTree") Then
             Return "ISNULL(" & prefix & ".HideTree,0) <> 1"
         End If
 

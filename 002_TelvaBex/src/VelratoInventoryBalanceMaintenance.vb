@@ -65,11 +65,11 @@ Public NotInheritable Class VelratoInventoryBalanceMaintenance
                 commitRepair = chunk + RefreshChunkSize >= itemIDs.Count
 
                 Using transaction = connection.BeginTransaction(IsolationLevel.Serializable)
-                    If Not (VelratoPostingLocks.KeyedAvailable(connection, transaction) AndAlso
-                            VelratoPostingLocks.TryEnter(connection, transaction,
+                    If Not (SilaPostingLocks.KeyedAvailable(connection, transaction) AndAlso
+                            SilaPostingLocks.TryEnter(connection, transaction,
                                 Nothing, itemIDs.GetRange(chunk, Math.Min(RefreshChunkSize, itemIDs.Count - chunk)),
                                 Nothing, False)) Then
-                        VelratoInventoryAtomicOperations.AcquireInvoicePostingLock(connection, transaction)
+                        SilaInventoryAtomicOperations.AcquireInvoicePostingLock(connection, transaction)
                     End If
 
                     For index = chunk To Math.Min(chunk + RefreshChunkSize - 1, itemIDs.Count - 1)
@@ -78,7 +78,7 @@ Public NotInheritable Class VelratoInventoryBalanceMaintenance
                             requestedItems.Columns.Add("ItemID", GetType(Long))
                             requestedItems.Columns.Add("StoreID", GetType(Long))
                             requestedItems.Rows.Add(repairedItemID, 0L)
-                            VelratoInventoryAtomicOperations.RefreshStockScope(requestedItems, connection, transaction,
+                            SilaInventoryAtomicOperations.RefreshStockScope(requestedItems, connection, transaction,
                                 False, 0, 0, False, True)
                         End Using
 

@@ -30,7 +30,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
         result = Nothing
 
         ' Returning False leaves the request unclaimed, so other handlers can try it.
-        If Not LooksLikeSpecificItemAnalysis(VelratoAccountingInsightService.Normalize(userText)) Then Return False
+        If Not LooksLikeSpecificItemAnalysis(SilaAccountingInsightService.Normalize(userText)) Then Return False
 
         Dim itemText As String = ExtractItemText(userText)
         ' Returning True with a failure stops further routing and asks for the item.
@@ -40,7 +40,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
         End If
 
         ' An unresolved or ambiguous item is not failed. It opens a pick session.
-        Dim resolution As SilaEntityResolutionResult = VelratoItemResolver.Resolve(New VelratoEntityRef("item") With {.Text = itemText}, logContext)
+        Dim resolution As SilaEntityResolutionResult = SilaItemResolver.Resolve(New VelratoEntityRef("item") With {.Text = itemText}, logContext)
         If resolution Is Nothing OrElse Not resolution.IsResolved Then
             result = BuildItemPendingResult(chatId, userText, itemText, resolution, logContext)
             Return True
@@ -58,7 +58,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
         Dim pendingKey As String = ""
         ' Only the latest pending plan for the chat is considered. A plan of another type is left
         ' untouched.
-        If Not VelratoAiSessionStore.TryGetLatestPendingPlanByChat(chatId, pending, pendingKey) OrElse pending Is Nothing Then Return False
+        If Not SilaAiSessionStore.TryGetLatestPendingPlanByChat(chatId, pending, pendingKey) OrElse pending Is Nothing Then Return False
         If Not IsInventoryAnalysisPendingType(pending.PendingEntityType) Then Return False
 
         ' A refusal returns before the pending plan is removed, so the plan stays in the store.
@@ -71,7 +71,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
         ' Dropping the plan and returning False lets the message be routed as a normal request
         ' instead of being read as an item name.
         If LooksLikeClearNewIntent(userText) Then
-            VelratoAiSessionStore.RemovePendingPlan(pending.SessionId)
+            SilaAiSessionStore.RemovePendingPlan(pending.SessionId)
             Return False
         End If
 
@@ -82,7 +82,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
         ' The pending plan is removed before resolving. If the item still does not resolve,
         ' BuildItemPendingResult saves a fresh session with a new id, so at most one item-analysis
         ' prompt stays open per round.
-        VelratoAiSessionStore.RemovePendingPlan(pending.SessionId)
+        SilaAiSessionStore.RemovePendingPlan(pending.SessionId)
         Dim state As SilaInventoryAnalysisItemPendingState = LoadPendingState(pending)
         ' The original request carries the store and date filters. The reply usually names only
         ' the item. Sources are tried in order: the saved state, then the session's UserText, then
@@ -91,7 +91,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
         If originalText Is Nothing Then originalText = pending.UserText
         If String.IsNullOrWhiteSpace(originalText) Then originalText = If(userText, "")
 
-        Dim resolution As SilaEntityResolutionResult = VelratoItemResolver.Resolve(New VelratoEntityRef("item") With {.Text = itemText}, logContext)
+        Dim resolution As SilaEntityResolutionResult = SilaItemResolver.Resolve(New VelratoEntityRef("item") With {.Text = itemText}, logContext)
         If resolution Is Nothing OrElse Not resolution.IsResolved Then
             result = BuildItemPendingResult(chatId, originalText, itemText, resolution, logContext)
             Return True
@@ -117,8 +117,8 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
         Dim accessRefusal As SilaProcessResult = VelratoTelegramSecrecy.RestrictedReaderRefusal()
         If accessRefusal IsNot Nothing Then Return accessRefusal
 
-        VelratoAiSessionStore.RemovePendingPlan(pending.SessionId)
-        Dim item As VelratoEntityRef = VelratoItemResolver.LookupById(entityId)
+        SilaAiSessionStore.RemovePendingPlan(pending.SessionId)
+        Dim item As VelratoEntityRef = SilaItemResolver.LookupById(entityId)
         If item Is Nothing Then Return SilaProcessResult.CreateFailure("الصنف المحدد لم يعد متاحاً. اكتب اسم الصنف أو رقمه مرة أخرى.", "")
 
         Dim state As SilaInventoryAnalysisItemPendingState = LoadPendingState(pending)
@@ -136,7 +136,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
     ''' negative-stock list. Anything unmatched falls back to the overall summary.
     ''' </summary>
     Public Shared Function Analyze(userText As String, logContext As SilaAiLogContext) As SilaAccountingInsightAnalysisResult
-        Dim normalized As String = VelratoAccountingInsightService.Normalize(userText)
+        Dim normalized As String = SilaAccountingInsightService.Normalize(userText)
 
         If LooksLikeSpecificItemAnalysis(normalized) Then
             Return AnalyzeItemMovement(userText, logContext)
@@ -166,28 +166,28 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
         Dim sql As String = "SELECT TOP 50" & vbLf &
             "  i.ItemID," & vbCrLf &
             "  i.ItemName," & vbCrLf &
-            "  " & VelratoItemMasterQueryHelper.CategoryNameExpression("i") & " AS ItemCategory," & vbLf &
+            "  " & SilaItemMasterQueryHelper.CategoryNameExpression("i") & " AS ItemCategory," & vbLf &
             "  CAST(ISNULL(i.ItemMelsavel, 0) AS decimal(18,3)) AS ItemMelsavel" & vbCrLf &
             "FROM TblItem i WITH (NOLOCK)" & vbCrLf &
-            "WHERE " & VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del") & vbCrLf &
+            "WHERE " & SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del") & vbCrLf &
             "  AND ISNULL(i.ItemMelsavel, 0) < 0" & vbCrLf &
             "ORDER BY i.ItemMelsavel ASC, i.ItemName"
 
-        Dim dt As DataTable = VelratoReadOnlySqlGuard.ExecuteSelect(sql, New SqlParameter() {}, logContext, "inventory_negative_stock")
+        Dim dt As DataTable = SilaReadOnlySqlGuard.ExecuteSelect(sql, New SqlParameter() {}, logContext, "inventory_negative_stock")
         Return BuildInventoryRowsMessage(dt, sql, "تحليل الأصناف ذات الرصيد السالب", "الفلاتر: رصيد الصنف أقل من صفر", "لا توجد أصناف رصيدها سالب حالياً.",
             Function(row) ValueText(row, "ItemID") & " - " & ValueText(row, "ItemName") & " | الرصيد " & Money(row, "ItemMelsavel") & " | الفئة " & ValueText(row, "ItemCategory"),
             "عالية", "راجع حركات هذه الأصناف أو نفذ جرد/تسوية من المسار المخصص بعد التأكد.")
     End Function
 
     Private Shared Function AnalyzeZeroCostMovements(userText As String, logContext As SilaAiLogContext) As SilaAccountingInsightAnalysisResult
-        Dim range As VelratoPlanDateRange = VelratoAccountingInsightService.ResolveDateRange(userText, logContext)
+        Dim range As VelratoPlanDateRange = SilaAccountingInsightService.ResolveDateRange(userText, logContext)
         Dim conditions As List(Of String) = BuildInventoryMovementConditions(range, logContext)
         ' A line is listed when either the line cost or the item-master cost is zero. NULL counts
         ' as zero.
         conditions.Add("(ISNULL(h.ItemCost, 0) = 0 OR ISNULL(i.ItemCost, 0) = 0)")
         ' The shared movement conditions only filter soft-deleted headers, so the item table gets
         ' its own soft-delete predicate here.
-        conditions.Add(VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del"))
+        conditions.Add(SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del"))
         Dim parameters As List(Of SqlParameter) = BuildDateParameters(range)
         ' The sign of each line's quantity comes from the sheet s and the line h. Summing ABS
         ' counts volume regardless of direction, so +5 and -5 give 10 rather than cancelling.
@@ -208,18 +208,18 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
             "GROUP BY i.ItemID, i.ItemName" & vbCrLf &
             "ORDER BY MovementLines DESC, i.ItemName"
 
-        Dim dt As DataTable = VelratoReadOnlySqlGuard.ExecuteSelect(sql, parameters, logContext, "inventory_zero_cost_movements")
-        Return BuildInventoryRowsMessage(dt, sql, "تحليل حركات المخزون بدون تكلفة", "الفترة: " & VelratoAccountingInsightService.FormatDateRange(range), "لا توجد حركات مخزون بتكلفة صفر ضمن الفلاتر المحددة.",
+        Dim dt As DataTable = SilaReadOnlySqlGuard.ExecuteSelect(sql, parameters, logContext, "inventory_zero_cost_movements")
+        Return BuildInventoryRowsMessage(dt, sql, "تحليل حركات المخزون بدون تكلفة", "الفترة: " & SilaAccountingInsightService.FormatDateRange(range), "لا توجد حركات مخزون بتكلفة صفر ضمن الفلاتر المحددة.",
             Function(row) ValueText(row, "ItemID") & " - " & ValueText(row, "ItemName") & " | عدد الحركات " & ValueText(row, "MovementLines") & " | الكمية " & Money(row, "MovementQty") & " | آخر حركة " & ValueText(row, "LastMovementDate"),
             "متوسطة", "التكلفة الصفرية قد تؤثر على الربح وقيمة المخزون؛ راجع بطاقة الصنف أو الفواتير.")
     End Function
 
     Private Shared Function AnalyzeMovementsWithoutStore(userText As String, logContext As SilaAiLogContext) As SilaAccountingInsightAnalysisResult
-        Dim range As VelratoPlanDateRange = VelratoAccountingInsightService.ResolveDateRange(userText, logContext)
+        Dim range As VelratoPlanDateRange = SilaAccountingInsightService.ResolveDateRange(userText, logContext)
         Dim conditions As List(Of String) = BuildInventoryMovementConditions(range, logContext)
         ' NULL and 0 both count as having no store.
         conditions.Add("ISNULL(h.StoreID, 0) = 0")
-        conditions.Add(VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del"))
+        conditions.Add(SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del"))
         Dim parameters As List(Of SqlParameter) = BuildDateParameters(range)
         ' One row per movement line, newest document first, with no grouping.
         Dim sql As String = "SELECT TOP 50" & vbCrLf &
@@ -237,8 +237,8 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
             "WHERE " & String.Join(" AND ", conditions.ToArray()) & vbCrLf &
             "ORDER BY f.DocumentDate DESC, f.FatoraID DESC"
 
-        Dim dt As DataTable = VelratoReadOnlySqlGuard.ExecuteSelect(sql, parameters, logContext, "inventory_movements_without_store")
-        Return BuildInventoryRowsMessage(dt, sql, "تحليل حركات المخزون بدون مخزن", "الفترة: " & VelratoAccountingInsightService.FormatDateRange(range), "لا توجد حركات مخزون بدون مخزن ضمن الفلاتر المحددة.",
+        Dim dt As DataTable = SilaReadOnlySqlGuard.ExecuteSelect(sql, parameters, logContext, "inventory_movements_without_store")
+        Return BuildInventoryRowsMessage(dt, sql, "تحليل حركات المخزون بدون مخزن", "الفترة: " & SilaAccountingInsightService.FormatDateRange(range), "لا توجد حركات مخزون بدون مخزن ضمن الفلاتر المحددة.",
             Function(row) ValueText(row, "DocumentDate") & " | " & ValueText(row, "SheetName") & " رقم " & ValueText(row, "DocumentNo") & " | " & ValueText(row, "ItemID") & " - " & ValueText(row, "ItemName"),
             "عالية", "وجود حركة بدون مخزن قد يسبب فروقات في أرصدة المخازن.")
     End Function
@@ -268,11 +268,11 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
             "  CAST(ISNULL(i.ItemMelsavel, 0) - ISNULL(m.CalculatedQty, 0) AS decimal(18,3)) AS DifferenceQty" & vbCrLf &
             "FROM TblItem i WITH (NOLOCK)" & vbCrLf &
             "LEFT JOIN MovementBalance m ON m.ItemID = i.ItemID" & vbCrLf &
-            "WHERE " & VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del") & vbCrLf &
+            "WHERE " & SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del") & vbCrLf &
             "  AND ABS(ISNULL(i.ItemMelsavel, 0) - ISNULL(m.CalculatedQty, 0)) > 0.001" & vbCrLf &
             "ORDER BY ABS(ISNULL(i.ItemMelsavel, 0) - ISNULL(m.CalculatedQty, 0)) DESC, i.ItemName"
 
-        Dim dt As DataTable = VelratoReadOnlySqlGuard.ExecuteSelect(sql, New SqlParameter() {}, logContext, "inventory_stored_balance_differences")
+        Dim dt As DataTable = SilaReadOnlySqlGuard.ExecuteSelect(sql, New SqlParameter() {}, logContext, "inventory_stored_balance_differences")
         Return BuildInventoryRowsMessage(dt, sql, "تحليل فروقات رصيد الصنف بين الرصيد المخزن والحركة المحسوبة", "الفترة: كل الحركات المتاحة", "لا توجد فروقات ظاهرة بين ItemMelsavel والحركة المحسوبة.",
             Function(row) ValueText(row, "ItemID") & " - " & ValueText(row, "ItemName") & " | المخزن " & Money(row, "StoredQty") & " | المحسوب " & Money(row, "CalculatedQty") & " | الفرق " & Money(row, "DifferenceQty"),
             "عالية", "هذه فروقات تحليلية تحتاج مراجعة قبل أي تسوية فعلية.")
@@ -288,7 +288,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
             Return New SilaAccountingInsightAnalysisResult() With {.Handled = True, .MessageText = "أحتاج تحديد الصنف للتحليل. مثال: حلل حركة صنف طابعة في المخزن الرئيسي شهر 4."}
         End If
 
-        Dim resolution As SilaEntityResolutionResult = VelratoItemResolver.Resolve(New VelratoEntityRef("item") With {.Text = itemText}, logContext)
+        Dim resolution As SilaEntityResolutionResult = SilaItemResolver.Resolve(New VelratoEntityRef("item") With {.Text = itemText}, logContext)
         If resolution Is Nothing OrElse Not resolution.IsResolved Then
             Return New SilaAccountingInsightAnalysisResult() With {.Handled = True, .MessageText = BuildItemNotResolvedMessage(itemText, resolution)}
         End If
@@ -308,14 +308,14 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
         ' A store that does not resolve is ignored. The analysis then covers all stores and the
         ' report prints no store line.
         If storeText <> "" Then
-            Dim storeResolution As SilaEntityResolutionResult = VelratoStoreResolver.Resolve(New VelratoEntityRef("store") With {.Text = storeText}, logContext)
+            Dim storeResolution As SilaEntityResolutionResult = SilaStoreResolver.Resolve(New VelratoEntityRef("store") With {.Text = storeText}, logContext)
             If storeResolution IsNot Nothing AndAlso storeResolution.IsResolved Then
                 storeId = storeResolution.ResolvedEntity.Id.Value
                 storeName = storeResolution.ResolvedEntity.Name
             End If
         End If
 
-        Dim range As VelratoPlanDateRange = VelratoAccountingInsightService.ResolveDateRange(userText, logContext)
+        Dim range As VelratoPlanDateRange = SilaAccountingInsightService.ResolveDateRange(userText, logContext)
         Dim conditions As List(Of String) = BuildInventoryMovementConditions(range, logContext)
         conditions.Add("h.ItemID = @item_id")
         Dim parameters As List(Of SqlParameter) = BuildDateParameters(range)
@@ -342,7 +342,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
             "JOIN TblSheet s WITH (NOLOCK) ON s.SheetID = f.DocumentType" & vbCrLf &
             "WHERE " & String.Join(" AND ", conditions.ToArray())
 
-        Dim dt As DataTable = VelratoReadOnlySqlGuard.ExecuteSelect(sql, parameters, logContext, "inventory_item_movement_analysis")
+        Dim dt As DataTable = SilaReadOnlySqlGuard.ExecuteSelect(sql, parameters, logContext, "inventory_item_movement_analysis")
         Dim row As DataRow = If(dt.Rows.Count > 0, dt.Rows(0), Nothing)
         ' This snapshot reads the item card with no date or store filter. When either filter
         ' applies, balanceDifference also includes movement outside the filter.
@@ -352,11 +352,11 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
             "  i.ItemName," & vbCrLf &
             "  CAST(ISNULL(i.ItemMelsavel, 0) AS decimal(18,3)) AS StoredItemMelsavel," & vbCrLf &
             "  CAST(ISNULL(i.ItemCost, 0) AS decimal(18,3)) AS ItemCost," & vbCrLf &
-            "  " & VelratoItemMasterQueryHelper.CategoryNameExpression("i") & " AS ItemCategory" & vbLf &
+            "  " & SilaItemMasterQueryHelper.CategoryNameExpression("i") & " AS ItemCategory" & vbLf &
             "FROM TblItem i WITH (NOLOCK)" & vbCrLf &
-            "WHERE " & VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del") & vbCrLf &
+            "WHERE " & SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del") & vbCrLf &
             "  AND i.ItemID = @item_id"
-        Dim balanceDt As DataTable = VelratoReadOnlySqlGuard.ExecuteSelect(balanceSqlText, New SqlParameter() {New SqlParameter("@item_id", SqlDbType.Int) With {.Value = item.Id.Value}}, logContext, "inventory_item_balance_snapshot")
+        Dim balanceDt As DataTable = SilaReadOnlySqlGuard.ExecuteSelect(balanceSqlText, New SqlParameter() {New SqlParameter("@item_id", SqlDbType.Int) With {.Value = item.Id.Value}}, logContext, "inventory_item_balance_snapshot")
         ' A soft-deleted or missing item returns no row. The stored balance then reads 0 and the
         ' category and cost lines are skipped.
         Dim balanceRow As DataRow = If(balanceDt.Rows.Count > 0, balanceDt.Rows(0), Nothing)
@@ -376,7 +376,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
         sb.AppendLine("تحليل حركة الصنف")
         sb.AppendLine("الصنف: " & item.Id.Value.ToString(CultureInfo.InvariantCulture) & " - " & item.Name)
         If storeName <> "" Then sb.AppendLine("المخزن: " & storeName)
-        sb.AppendLine("الفترة: " & VelratoAccountingInsightService.FormatDateRange(range))
+        sb.AppendLine("الفترة: " & SilaAccountingInsightService.FormatDateRange(range))
         If balanceRow IsNot Nothing Then
             sb.AppendLine("الفئة: " & ValueText(balanceRow, "ItemCategory"))
             sb.AppendLine("تكلفة الوحدة: " & Money(balanceRow, "ItemCost"))
@@ -445,7 +445,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
     End Function
 
     Private Shared Function AnalyzeInventorySummary(userText As String, logContext As SilaAiLogContext) As SilaAccountingInsightAnalysisResult
-        Dim range As VelratoPlanDateRange = VelratoAccountingInsightService.ResolveDateRange(userText, logContext)
+        Dim range As VelratoPlanDateRange = SilaAccountingInsightService.ResolveDateRange(userText, logContext)
         Dim conditions As List(Of String) = BuildInventoryMovementConditions(range, logContext)
         Dim parameters As List(Of SqlParameter) = BuildDateParameters(range)
         Dim signedQty As String = VelratoInventoryMovementSemantics.BuildSignedQuantitySql("s", "h")
@@ -460,11 +460,11 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
             "JOIN TblSheet s WITH (NOLOCK) ON s.SheetID = f.DocumentType" & vbCrLf &
             "WHERE " & String.Join(" AND ", conditions.ToArray())
 
-        Dim dt As DataTable = VelratoReadOnlySqlGuard.ExecuteSelect(sql, parameters, logContext, "inventory_summary")
+        Dim dt As DataTable = SilaReadOnlySqlGuard.ExecuteSelect(sql, parameters, logContext, "inventory_summary")
         Dim row As DataRow = If(dt.Rows.Count > 0, dt.Rows(0), Nothing)
         Dim sb As New StringBuilder()
         sb.AppendLine("تحليل حركة المخزون")
-        sb.AppendLine("الفترة: " & VelratoAccountingInsightService.FormatDateRange(range))
+        sb.AppendLine("الفترة: " & SilaAccountingInsightService.FormatDateRange(range))
         sb.AppendLine()
         sb.AppendLine("عدد الحركات: " & If(row Is Nothing, "0", ValueText(row, "MovementLines")))
         sb.AppendLine("عدد الأصناف المتحركة: " & If(row Is Nothing, "0", ValueText(row, "ItemCount")))
@@ -479,14 +479,14 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
 
     Friend Shared Function BuildInventoryMovementConditions(range As VelratoPlanDateRange, logContext As SilaAiLogContext) As List(Of String)
         Dim conditions As New List(Of String) From {
-            VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblFatora", "f", "Del"),
+            SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblFatora", "f", "Del"),
             "ISNULL(f.DocumentWait, 0) <> 1",
             "ISNULL(s.StopFatoraHaraka, 0) <> 1",
             "ISNULL(h.HideRow, 0) = 0",
             "s.DocumentType NOT IN (" & VelratoInventoryMovementSemantics.GetExcludedDocumentTypesSqlList() & ")"
         }
 
-        Dim sheetCondition As String = VelratoPermissionService.BuildCurrentSheetPermissionCondition("f.DocumentType", logContext, "inventory_insight")
+        Dim sheetCondition As String = SilaPermissionService.BuildCurrentSheetPermissionCondition("f.DocumentType", logContext, "inventory_insight")
         If sheetCondition <> "" Then conditions.Add(sheetCondition)
         If range IsNot Nothing AndAlso range.From <> "" AndAlso range.To <> "" Then conditions.Add("CONVERT(date, f.DocumentDate) BETWEEN @from_date AND @to_date")
         Return conditions
@@ -549,7 +549,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
     ''' الصنف طابعة في المخزن الرئيسي شهر 4" becomes "طابعة".
     ''' </summary>
     Private Shared Function ExtractItemText(userText As String) As String
-        Dim text As String = VelratoDateRangeResolver.StripDateExpressions(If(userText, ""))
+        Dim text As String = SilaDateRangeResolver.StripDateExpressions(If(userText, ""))
         text = Regex.Replace(text, "(?:^|\s)(?:في|من)\s+(?:المخزن|مخزن)\s+.+$", " ", RegexOptions.IgnoreCase)
         text = Regex.Replace(text, "\s*(?:و)?(?:معرفة|معرفه|اعرف|عرفني|سبب|اسباب|أسباب)\s+(?:سبب\s+)?(?:الرصيد\s+)?(?:السالب|بالسالب).*$", " ", RegexOptions.IgnoreCase)
         text = Regex.Replace(text, "\s*(?:و)?(?:الرصيد\s+السالب|رصيد\s+سالب|بالسالب).*$", " ", RegexOptions.IgnoreCase)
@@ -592,7 +592,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
                   "اكتب اسم صنف آخر أو رقم الصنف."
         End If
 
-        VelratoAiSessionStore.SavePendingPlan(pending)
+        SilaAiSessionStore.SavePendingPlan(pending)
         Return SilaProcessResult.CreateNeedUserPick(msg, reply, pending)
     End Function
 
@@ -670,12 +670,12 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
         Dim term As String = (If(itemText, "")).Trim()
         If term = "" Then Return result
 
-        Dim dt As DataTable = VelratoReadOnlySqlGuard.ExecuteSelect(
+        Dim dt As DataTable = SilaReadOnlySqlGuard.ExecuteSelect(
             "SELECT TOP 10" & vbCrLf &
             "  i.ItemID," & vbCrLf &
             "  i.ItemName" & vbCrLf &
             "FROM TblItem i WITH (NOLOCK)" & vbCrLf &
-            "WHERE " & VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del") & vbCrLf &
+            "WHERE " & SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del") & vbCrLf &
             "  AND (" & vbCrLf &
             "       i.ItemName LIKE N'%' + @term + N'%'" & vbCrLf &
             "       OR ISNULL(i.ItemFullName, N'') LIKE N'%' + @term + N'%'" & vbCrLf &
@@ -708,7 +708,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
     ''' Stock-list, general inventory and other accounting phrases end the pick.
     ''' </summary>
     Private Shared Function LooksLikeClearNewIntent(userText As String) As Boolean
-        Dim text As String = VelratoAccountingInsightService.Normalize(userText)
+        Dim text As String = SilaAccountingInsightService.Normalize(userText)
         If text = "" Then Return False
         If LooksLikeSpecificItemAnalysis(text) Then Return False
         If VelratoCanonicalTerms.ContainsAny(text, "اصناف", "أصناف") AndAlso
@@ -754,7 +754,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
     Private Shared Function ExtractStoreText(userText As String) As String
         Dim match As Match = Regex.Match(If(userText, ""), "(?:في|من)\s+(?:المخزن|مخزن)\s+(.+)$", RegexOptions.IgnoreCase)
         If Not match.Success Then Return ""
-        Return Regex.Replace(VelratoDateRangeResolver.StripDateExpressions(match.Groups(1).Value), "\s+", " ").Trim()
+        Return Regex.Replace(SilaDateRangeResolver.StripDateExpressions(match.Groups(1).Value), "\s+", " ").Trim()
     End Function
 
     ''' <summary>
@@ -786,10 +786,10 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
     ''' Uses the journal analyzer's formatting so both reports print values the same way.
     ''' </summary>
     Private Shared Function ValueText(row As DataRow, columnName As String) As String
-        Return VelratoJournalMovementAnalyzer.ValueText(row, columnName)
+        Return SilaJournalMovementAnalyzer.ValueText(row, columnName)
     End Function
 
     Private Shared Function Money(row As DataRow, columnName As String) As String
-        Return VelratoJournalMovementAnalyzer.Money(row, columnName)
+        Return SilaJournalMovementAnalyzer.Money(row, columnName)
     End Function
 End Class

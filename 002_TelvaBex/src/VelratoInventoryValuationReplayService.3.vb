@@ -60,9 +60,9 @@ Partial Public NotInheritable Class VelratoInventoryValuationReplayService
         Next
         ' Runs after every update and insert so tagging, validation and refresh see the final set
         ' of lines.
-        VelratoDimensionTags.ApplyInvoiceDimensions(con, tx, plan.Invoice, plan.Sheet, False, True)
+        SilaDimensionTags.ApplyInvoiceDimensions(con, tx, plan.Invoice, plan.Sheet, False, True)
         VelratoInvoiceDocumentPostingService.ValidateJournal(con, tx, plan.Qaid)
-        VelratoInventoryAtomicOperations.RefreshJournal(plan.Qaid, con, tx)
+        SilaInventoryAtomicOperations.RefreshJournal(plan.Qaid, con, tx)
     End Sub
 
     ''' <summary>
@@ -128,7 +128,7 @@ Partial Public NotInheritable Class VelratoInventoryValuationReplayService
             "f.FatoraTotal AS HeaderBaseGross,f.CurrFatoraAlkhasm AS HeaderCurrencyDiscount,f.FatoraAlkhasm AS HeaderBaseDiscount," &
             "f.CurrFatoraAlsafy AS HeaderCurrencyNet,f.FatoraAlsafy AS HeaderBaseNet," & discountPercent & " AS HeaderDiscountPercent,ISNULL(n.QaidDon,0) AS QaidDon," &
             "s.DocumentType AS FormType,ISNULL(i.ItemType,0) AS ItemType," & orderLinkedReceipt & " AS OrderLinkedReceipt," & awaitingPricing & " AS AwaitingPricing " &
-            "FROM " & VelratoInventoryEffectiveMovementProjection.ReadSource(con, tx) & " h " &
+            "FROM " & SilaInventoryEffectiveMovementProjection.ReadSource(con, tx) & " h " &
             "JOIN dbo.TblFatora f ON f.FatoraID=h.FatoraID AND f.DocumentType=h.DocumentType " &
             "JOIN dbo.TblSheet s ON s.SheetID=h.DocumentType " &
             "JOIN dbo.TblItem i ON i.ItemID=h.ItemID " &

@@ -21,7 +21,7 @@ Partial Public NotInheritable Class VelratoInventoryValuationReplayService
             ' Serializable isolation plus the posting lock keep the rows read here fixed until
             ' commit, so the snapshot matches the data the preview was built from.
             Using tx = con.BeginTransaction(IsolationLevel.Serializable)
-                VelratoInventoryAtomicOperations.AcquireInvoicePostingLock(con, tx)
+                SilaInventoryAtomicOperations.AcquireInvoicePostingLock(con, tx)
                 ' The effective path is taken only when no approval is proposed and at least one
                 ' accepted link row exists. HOLDLOCK keeps that range locked until commit.
                 Dim effective = Not proposedApproved AndAlso Exists(con, tx, "TblInventoryEffectiveMovementLink") AndAlso

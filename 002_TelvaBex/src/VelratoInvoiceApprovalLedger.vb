@@ -82,16 +82,16 @@ Public NotInheritable Class VelratoInvoiceApprovalLedger
         SyncLock Gate
             ' Only the first completion counts. Later calls, including calls on acknowledged
             ' entries, change nothing and raise no event.
-            If entry.State <> VelratoInvoiceApprovalState.Pending Then Return
+            If entry.State <> SilaInvoiceApprovalState.Pending Then Return
             If String.IsNullOrWhiteSpace(outcomeText) Then
-                entry.State = VelratoInvoiceApprovalState.Succeeded
+                entry.State = SilaInvoiceApprovalState.Succeeded
                 entry.FailureText = ""
             Else
-                entry.State = VelratoInvoiceApprovalState.Failed
+                entry.State = SilaInvoiceApprovalState.Failed
                 entry.FailureText = outcomeText.Trim()
             End If
             ' A failure keeps both the entry and its trace file until Acknowledge removes them.
-            If entry.State = VelratoInvoiceApprovalState.Succeeded Then
+            If entry.State = SilaInvoiceApprovalState.Succeeded Then
                 Entries.Remove(entry)
                 DeleteTraceQuiet(entry.TracePath)
             End If
@@ -124,7 +124,7 @@ Public NotInheritable Class VelratoInvoiceApprovalLedger
     Public Shared Function PendingCount(connectionString As String) As Integer
         SyncLock Gate
             Return Entries.Count(
-                Function(e) e.State = VelratoInvoiceApprovalState.Pending AndAlso
+                Function(e) e.State = SilaInvoiceApprovalState.Pending AndAlso
                             SameCompany(e, connectionString))
         End SyncLock
     End Function
@@ -132,7 +132,7 @@ Public NotInheritable Class VelratoInvoiceApprovalLedger
     Public Shared Function PendingTasks(connectionString As String) As Threading.Tasks.Task(Of String)()
         SyncLock Gate
             Return Entries _
-                .Where(Function(e) e.State = VelratoInvoiceApprovalState.Pending AndAlso
+                .Where(Function(e) e.State = SilaInvoiceApprovalState.Pending AndAlso
                                     SameCompany(e, connectionString)) _
                 .Select(Function(e) e.PostingTask) _
                 .ToArray()
@@ -155,7 +155,7 @@ Public NotInheritable Class VelratoInvoiceApprovalLedger
     Public Shared Function Failed(connectionString As String) As IList(Of SilaInvoiceApprovalEntry)
         SyncLock Gate
             Return Entries _
-                .Where(Function(e) e.State = VelratoInvoiceApprovalState.Failed AndAlso
+                .Where(Function(e) e.State = SilaInvoiceApprovalState.Failed AndAlso
                                    Not e.Acknowledged AndAlso
                                    SameCompany(e, connectionString)) _
                 .ToList()
@@ -173,7 +173,7 @@ Public NotInheritable Class VelratoInvoiceApprovalLedger
                                              connectionString As String) As Boolean
         If task Is Nothing Then Return False
         SyncLock Gate
-            Return Entries.Any(Function(e) e.State = VelratoInvoiceApprovalState.Pending AndAlso
+            Return Entries.Any(Function(e) e.State = SilaInvoiceApprovalState.Pending AndAlso
                                            ReferenceEquals(e.PostingTask, task) AndAlso
                                            SameCompany(e, connectionString))
         End SyncLock
@@ -188,7 +188,7 @@ Public NotInheritable Class VelratoInvoiceApprovalLedger
                                        sheet As Long) As SilaInvoiceApprovalEntry
         SyncLock Gate
             Return Entries.FirstOrDefault(
-                Function(e) e.State = VelratoInvoiceApprovalState.Pending AndAlso
+                Function(e) e.State = SilaInvoiceApprovalState.Pending AndAlso
                               SameCompany(e, connectionString) AndAlso
                               e.FatoraID = fatoraId AndAlso e.Sheet = sheet)
         End SyncLock

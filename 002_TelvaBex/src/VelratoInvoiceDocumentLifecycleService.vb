@@ -25,7 +25,7 @@ Public NotInheritable Class VelratoInvoiceDocumentLifecycleService
                         ' بعد نجاح الكومت: إخطار إعادة الحساب الخلفي.
                         ' لا يفشل إخطاره العملية المؤكدة.
                         Try
-                            VelratoBackdatedCostReplay.NotifySaved(connectionString, invoice, sheet, System.Math.Max(0L, userID))
+                            SilaBackdatedCostReplay.NotifySaved(connectionString, invoice, sheet, System.Math.Max(0L, userID))
                         Catch
                         End Try
                     Catch
@@ -73,7 +73,7 @@ Public NotInheritable Class VelratoInvoiceDocumentLifecycleService
                         ' بعد نجاح الكومت: إخطار إعادة الحساب الخلفي.
                         ' لا يفشل إخطاره العملية المؤكدة.
                         Try
-                            VelratoBackdatedCostReplay.NotifySaved(connectionString, invoice, sheet, System.Math.Max(0L, userID))
+                            SilaBackdatedCostReplay.NotifySaved(connectionString, invoice, sheet, System.Math.Max(0L, userID))
                         Catch
                         End Try
                     Catch
@@ -118,7 +118,7 @@ Public NotInheritable Class VelratoInvoiceDocumentLifecycleService
         If con Is Nothing OrElse con.State <> ConnectionState.Open OrElse tx Is Nothing OrElse tx.Connection IsNot con Then Throw New InvalidOperationException("يلزم اتصال ومعاملة المستند المفتوحة نفسها.")
         ' userID 0 is accepted. invoice and sheet must be positive.
         If invoice <= 0 OrElse sheet <= 0 OrElse userID < 0 Then Throw New ArgumentException("بيانات المستند أو المستخدم غير صحيحة.")
-        VelratoInventoryAtomicOperations.AcquireInvoicePostingLock(con, tx)
+        SilaInventoryAtomicOperations.AcquireInvoicePostingLock(con, tx)
         ' UPDLOCK,HOLDLOCK keeps the header row locked until the transaction ends, so the state
         ' checks below still hold during the writes. Only sheets of form type 1, 2, 3, 4 or 14
         ' qualify.
@@ -207,14 +207,14 @@ Public NotInheritable Class VelratoInvoiceDocumentLifecycleService
                                                                                                         End Sub))
                 marbleSvc.CancelAccrual(con, tx, invoice, sheet)
             End If
-            If Number(head(0), "DocumentFormType") = 1D OrElse Number(head(0), "DocumentFormType") = 3D Then VelratoMarbleWaste.CancelWithin(con, tx, invoice, sheet, userID)
-            Dim itemIDs = VelratoInventoryAtomicOperations.RefreshStockScope(affected, con, tx, Not manufacturingMode, invoice, sheet, False, False)
+            If Number(head(0), "DocumentFormType") = 1D OrElse Number(head(0), "DocumentFormType") = 3D Then SilaMarbleWaste.CancelWithin(con, tx, invoice, sheet, userID)
+            Dim itemIDs = SilaInventoryAtomicOperations.RefreshStockScope(affected, con, tx, Not manufacturingMode, invoice, sheet, False, False)
             If manufacturingMode Then
                 Dim settingsCost = Read(con, tx,
                     "SELECT TOP(1) ISNULL(CostAsSarShra,0) AS CostAsSarShra " &
                     "FROM dbo.TblProgSetting", invoice, sheet)
                 For Each itemID In itemIDs
-                    Dim costResult = VelratoItemCostService.RefreshItem(
+                    Dim costResult = SilaItemCostService.RefreshItem(
                         con, tx, itemID,
                         settingsCost.Rows.Count > 0 AndAlso Number(
                             settingsCost.Rows(0), "CostAsSarShra") <> 0D)
@@ -237,7 +237,7 @@ Public NotInheritable Class VelratoInvoiceDocumentLifecycleService
             Dim accounts = entries.DefaultView.ToTable(True, "TreeID")
             For Each a As DataRow In accounts.Rows
                 If Number(a, "TreeID") <= 0 Then Throw New InvalidOperationException("أحد حسابات قيد المستند غير صحيح؛ لم تتغير البيانات.")
-                VelratoInventoryAtomicOperations.RefreshAccount(CLng(Number(a, "TreeID")), con, tx)
+                SilaInventoryAtomicOperations.RefreshAccount(CLng(Number(a, "TreeID")), con, tx)
             Next
             If manufacturingMode Then VelratoInvoiceDocumentPostingService.RecordManufacturingOperation(con, tx, invoice, sheet, If(restore, "استعادة التصنيع كمسودة", "حذف التصنيع"), manufacturingBeforeSnapshot, VelratoInvoiceDocumentPostingService.CaptureSnapshot(con, tx, invoice, sheet, 14, True))
         End Using

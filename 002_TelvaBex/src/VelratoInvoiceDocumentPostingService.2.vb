@@ -326,7 +326,7 @@ Public Partial NotInheritable Class VelratoInvoiceDocumentPostingService
                                 result.BecameDraft = False : result.PreservedApprovedState = True
                                 result.AccountID = Convert.ToInt64(Number(header, "TreeID"))
                                 result.AccountCurrencyID = Convert.ToInt64(Number(header, "CurrID"))
-                                result.AccountBalance = VelratoInventoryAtomicOperations.ReadAccountBalance(
+                                result.AccountBalance = SilaInventoryAtomicOperations.ReadAccountBalance(
                                     result.AccountID, result.AccountCurrencyID, baseCurrencyID, con, tx)
                                 result.DocumentSnapshot = expectedSnapshot
                                 tx.Commit() : Return result
@@ -358,7 +358,7 @@ Public Partial NotInheritable Class VelratoInvoiceDocumentPostingService
                             ' holds it, not only the stores on the lines. UNION drops duplicate
                             ' pairs.
                             Dim costScope As List(Of Long) =
-                                VelratoInventoryAtomicOperations.RefreshStockScope(
+                                SilaInventoryAtomicOperations.RefreshStockScope(
                                     Query(con, tx,
                                          "SELECT DISTINCT ItemID,StoreID FROM dbo.TblFatoraHaraka " &
                                          "WHERE FatoraID=@invoice AND DocumentType=@sheet UNION " &
@@ -367,12 +367,12 @@ Public Partial NotInheritable Class VelratoInvoiceDocumentPostingService
                                          "WHERE FatoraID=@invoice AND DocumentType=@sheet)",
                                          "@invoice", invoice, "@sheet", sheet),
                                     con, tx, False, invoice, sheet, False, False)
-                            Dim costResults As Dictionary(Of Long, VelratoItemCostRefreshResult) =
-                                VelratoItemCostService.RefreshItems(con, tx, costScope, costAsLastPurchase)
+                            Dim costResults As Dictionary(Of Long, SilaItemCostRefreshResult) =
+                                SilaItemCostService.RefreshItems(con, tx, costScope, costAsLastPurchase)
                             ' Results are checked in ascending item order. When several fail, the
                             ' lowest item ID's message is thrown and everything rolls back.
                             For Each itemID In costScope.OrderBy(Function(value) value)
-                                Dim costResult As VelratoItemCostRefreshResult = costResults(itemID)
+                                Dim costResult As SilaItemCostRefreshResult = costResults(itemID)
                                 If Not costResult.Success Then Throw New InvalidOperationException(costResult.ErrorMessage)
                             Next
                             ' Every account on the journal lines is refreshed in ascending TreeID
@@ -382,12 +382,12 @@ Public Partial NotInheritable Class VelratoInvoiceDocumentPostingService
                                 "AND DocumentID=@invoice AND DocumentType=@sheet", "@qaid", qaid,
                                 "@invoice", invoice, "@sheet", sheet).Select("", "TreeID")
                                 If Number(row, "TreeID") > 0D Then _
-                                    VelratoInventoryAtomicOperations.RefreshAccount(
+                                    SilaInventoryAtomicOperations.RefreshAccount(
                                         CLng(row("TreeID")), con, tx)
                             Next
                             result.AccountID = Convert.ToInt64(Number(header, "TreeID"))
                             result.AccountCurrencyID = Convert.ToInt64(Number(header, "CurrID"))
-                            result.AccountBalance = VelratoInventoryAtomicOperations.ReadAccountBalance(
+                            result.AccountBalance = SilaInventoryAtomicOperations.ReadAccountBalance(
                                 result.AccountID, result.AccountCurrencyID, baseCurrencyID, con, tx)
                             ' A fresh snapshot is returned because the writes above change what
                             ' the caller last read.
@@ -471,7 +471,7 @@ Public Partial NotInheritable Class VelratoInvoiceDocumentPostingService
                     ' those items and of the selected item, and the selected pair itself when both
                     ' IDs are positive, even if no store row exists for it.
                     Dim itemScope As List(Of Long) =
-                        VelratoInventoryAtomicOperations.RefreshStockScope(
+                        SilaInventoryAtomicOperations.RefreshStockScope(
                             Query(con, tx,
                                   "SELECT DISTINCT ItemID,StoreID FROM dbo.TblFatoraHaraka " &
                                   "WHERE FatoraID=@invoice AND DocumentType=@sheet UNION " &
@@ -483,10 +483,10 @@ Public Partial NotInheritable Class VelratoInvoiceDocumentPostingService
                                   "@invoice", invoice, "@sheet", sheet,
                                   "@item", selectedItem, "@store", selectedStore),
                             con, tx, False, invoice, sheet, includeWaiting, False)
-                    Dim costResults As Dictionary(Of Long, VelratoItemCostRefreshResult) =
-                        VelratoItemCostService.RefreshItems(con, tx, itemScope, costAsLastPurchase)
+                    Dim costResults As Dictionary(Of Long, SilaItemCostRefreshResult) =
+                        SilaItemCostService.RefreshItems(con, tx, itemScope, costAsLastPurchase)
                     For Each itemID In itemScope.OrderBy(Function(value) value)
-                        Dim result As VelratoItemCostRefreshResult = costResults(itemID)
+                        Dim result As SilaItemCostRefreshResult = costResults(itemID)
                         If Not result.Success Then Throw New InvalidOperationException(result.ErrorMessage)
                     Next
                     Dim final As New VelratoInvoicePostingResult With {
@@ -494,7 +494,7 @@ Public Partial NotInheritable Class VelratoInvoiceDocumentPostingService
                         .AccountID = Convert.ToInt64(Number(header, "TreeID")),
                         .AccountCurrencyID = Convert.ToInt64(Number(header, "CurrID")),
                         .DocumentSnapshot = CaptureSnapshot(con, tx, invoice, sheet, formType, True)}
-                    final.AccountBalance = VelratoInventoryAtomicOperations.ReadAccountBalance(
+                    final.AccountBalance = SilaInventoryAtomicOperations.ReadAccountBalance(
                         final.AccountID, final.AccountCurrencyID, baseCurrencyID, con, tx)
                     tx.Commit()
                     ' The replay notice runs after commit and outside the transaction. Its failure
@@ -502,7 +502,7 @@ Public Partial NotInheritable Class VelratoInvoiceDocumentPostingService
                     ' and a negative user number is sent as 0.
                     If formType <> 14 Then
                         Try
-                            VelratoBackdatedCostReplay.NotifySaved(
+                            SilaBackdatedCostReplay.NotifySaved(
                                 connectionString, invoice, sheet,
                                 Math.Max(0L, VelratoWorkspaceAuthorizationService.CurrentUserNumber()))
                         Catch
@@ -560,10 +560,10 @@ Public Partial NotInheritable Class VelratoInvoiceDocumentPostingService
                 ' The StoreID read above is the old store. The old store, and the new one when it
                 ' differs, both get their stock refreshed.
                 Dim itemID As Long = CLng(lines.Rows(0)("ItemID"))
-                VelratoInventoryAtomicOperations.RefreshStock(itemID,
+                SilaInventoryAtomicOperations.RefreshStock(itemID,
                     CLng(lines.Rows(0)("StoreID")), con, tx, True)
                 If store <> CLng(lines.Rows(0)("StoreID")) Then _
-                    VelratoInventoryAtomicOperations.RefreshStock(itemID, store, con, tx, True)
+                    SilaInventoryAtomicOperations.RefreshStock(itemID, store, con, tx, True)
                 ' beforeCommit runs inside the open transaction. If it throws, disposing the
                 ' uncommitted transaction rolls back the store change.
                 If beforeCommit IsNot Nothing Then beforeCommit()

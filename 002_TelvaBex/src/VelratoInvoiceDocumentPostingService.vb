@@ -33,7 +33,7 @@ Partial Public NotInheritable Class VelratoInvoiceDocumentPostingService
             If request.ExpectedDocumentWait = 0 AndAlso request.DocumentWait = 0 Then VelratoManufacturingDemandService.ValidateReservedSources(connection, transaction, request.FatoraID, request.SheetID, False) : VelratoInventoryValuationReplayService.Apply(connection, transaction, request.FatoraID, request.SheetID, True, request.CostAsLastPurchase, VelratoWorkspaceAuthorizationService.CurrentUserNumber(), VelratoInventoryValuationReplayService.TokenAllowsLockedRewrite(request.RevaluationPreviewToken)) : header = Query(connection, transaction, "SELECT * FROM dbo.TblFatora WHERE FatoraID=@invoice AND DocumentType=@sheet", "@invoice", request.FatoraID, "@sheet", request.SheetID).Rows(0)
             ' OutputCurrencyTotal is the base total divided by CurrSarf. For example, 1000 at a
             ' rate of 4 gives 250.
-            If request.ExpectedDocumentWait = 0 AndAlso request.DocumentWait = 0 Then Dim batch = VelratoManufacturingBatchService.Load(connection, transaction, request.FatoraID, request.SheetID, True) : result.ManufacturingOutputs = batch.Outputs : result.QaidID = CLng(Number(header, "QaidID")) : result.PreservedApprovedState = True : result.OutputBaseTotal = batch.Outputs.Sum(Function(o) o.InventoryCostTotal) : result.ExpenseBaseTotal = batch.Outputs.Sum(Function(o) o.ExpenseAllocated) : result.OutputCurrencyTotal = Money(result.OutputBaseTotal / Number(header, "CurrSarf")) : result.BaseTotal = Number(header, "FatoraTotal") : result.BaseDiscount = Number(header, "FatoraAlkhasm") : result.BaseNet = Number(header, "FatoraAlsafy") : result.AccountID = CLng(Number(header, "TreeID")) : result.AccountCurrencyID = CLng(Number(header, "CurrID")) : result.AccountBalance = VelratoInventoryAtomicOperations.ReadAccountBalance(result.AccountID, result.AccountCurrencyID, request.BaseCurrencyID, connection, transaction) : result.DocumentSnapshot = CaptureSnapshot(connection, transaction, request.FatoraID, request.SheetID, 14, True) : RecordManufacturingOperation(connection, transaction, request.FatoraID, request.SheetID, "إعادة احتساب التصنيع", request.ExpectedDocumentSnapshot, result.DocumentSnapshot) : Return result
+            If request.ExpectedDocumentWait = 0 AndAlso request.DocumentWait = 0 Then Dim batch = VelratoManufacturingBatchService.Load(connection, transaction, request.FatoraID, request.SheetID, True) : result.ManufacturingOutputs = batch.Outputs : result.QaidID = CLng(Number(header, "QaidID")) : result.PreservedApprovedState = True : result.OutputBaseTotal = batch.Outputs.Sum(Function(o) o.InventoryCostTotal) : result.ExpenseBaseTotal = batch.Outputs.Sum(Function(o) o.ExpenseAllocated) : result.OutputCurrencyTotal = Money(result.OutputBaseTotal / Number(header, "CurrSarf")) : result.BaseTotal = Number(header, "FatoraTotal") : result.BaseDiscount = Number(header, "FatoraAlkhasm") : result.BaseNet = Number(header, "FatoraAlsafy") : result.AccountID = CLng(Number(header, "TreeID")) : result.AccountCurrencyID = CLng(Number(header, "CurrID")) : result.AccountBalance = SilaInventoryAtomicOperations.ReadAccountBalance(result.AccountID, result.AccountCurrencyID, request.BaseCurrencyID, connection, transaction) : result.DocumentSnapshot = CaptureSnapshot(connection, transaction, request.FatoraID, request.SheetID, 14, True) : RecordManufacturingOperation(connection, transaction, request.FatoraID, request.SheetID, "إعادة احتساب التصنيع", request.ExpectedDocumentSnapshot, result.DocumentSnapshot) : Return result
             ' Every other state transition goes through the ordinary save.
             SaveOrdinaryWithin(connection, transaction, request, header, True, result, Nothing) : Return result
         Finally
@@ -185,7 +185,7 @@ Partial Public NotInheritable Class VelratoInvoiceDocumentPostingService
         AssertReviewDraftSaved(con, tx, header, request)
         ' The actor is read before recording, so the verification below checks the same user.
         Dim actor As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
-        Dim source As VelratoManufacturingReviewSource = VelratoManufacturingReviewService.RecordWithin(con, tx, request.FatoraID, request.SheetID, preview, request.ReviewRecipientUserNo)
+        Dim source As SilaManufacturingReviewSource = SilaManufacturingReviewService.RecordWithin(con, tx, request.FatoraID, request.SheetID, preview, request.ReviewRecipientUserNo)
         Dim result As VelratoInvoicePostingResult = New VelratoInvoicePostingResult() With {
             .NeedsReview = True,
             .BecameDraft = True,
@@ -199,7 +199,7 @@ Partial Public NotInheritable Class VelratoInvoiceDocumentPostingService
         If beforeCommit IsNot Nothing Then beforeCommit()
         AssertSnapshot(con, tx, request.FatoraID, request.SheetID, 14, request.ExpectedDocumentSnapshot)
         VelratoInventoryValuationReplayService.ValidatePreview(con, tx, request.FatoraID, request.SheetID, request.RevaluationPreviewToken)
-        VelratoManufacturingReviewService.VerifyRecordedWithin(con, tx, source, actor)
+        SilaManufacturingReviewService.VerifyRecordedWithin(con, tx, source, actor)
         Return result
     End Function
 

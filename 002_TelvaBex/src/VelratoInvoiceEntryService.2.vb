@@ -18,7 +18,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
             Return lineResult
         End If
 
-        Dim connectionString = VelratoSqlExecutor.GetConnectionString()
+        Dim connectionString = SilaSqlExecutor.GetConnectionString()
         If String.IsNullOrWhiteSpace(connectionString) Then
             lineResult.ErrorMessage = "تعذر قراءة اتصال قاعدة البيانات."
             Return lineResult
@@ -27,7 +27,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
         ' The user ID and nowValue are read once, so the log and the entry use the same user and
         ' timestamp.
         Dim userId = SafeCurrentUserId()
-        VelratoUserHistoryService.LogUserContextAppliedToSave("invoice_reapproval", userId, logContext)
+        SilaUserHistoryService.LogUserContextAppliedToSave("invoice_reapproval", userId, logContext)
         Dim nowValue = DateTime.Now
         Dim saveResult As VelratoInvoiceEntrySaveResult = Nothing
 
@@ -118,7 +118,7 @@ WHERE FatoraID=@fatora_id
 
                         ' This runs inside the same transaction before the commit, so its writes
                         ' are saved or rolled back together with the entry changes.
-                        VelratoMarbleWaste.SynchronizeWithin(con, tx, context.FatoraID, context.SheetId, userId)
+                        SilaMarbleWaste.SynchronizeWithin(con, tx, context.FatoraID, context.SheetId, userId)
                         tx.Commit()
                     Catch
                         ' Rollback is wrapped so that a rollback failure cannot hide the original
@@ -247,28 +247,28 @@ WHERE FatoraID=@fatora_id
 
         Try
             Dim sourceConnectionString = saveResult.CapturedPrintSource
-            If String.IsNullOrWhiteSpace(sourceConnectionString) Then sourceConnectionString = VelratoSqlExecutor.GetConnectionString()
+            If String.IsNullOrWhiteSpace(sourceConnectionString) Then sourceConnectionString = SilaSqlExecutor.GetConnectionString()
             Dim sourceBuilder As New SqlConnectionStringBuilder(sourceConnectionString)
-            Dim currentBuilder As New SqlConnectionStringBuilder(VelratoSqlExecutor.GetConnectionString())
+            Dim currentBuilder As New SqlConnectionStringBuilder(SilaSqlExecutor.GetConnectionString())
             ' Both strings are normalised through SqlConnectionStringBuilder and then compared
             ' ordinally. A mismatch throws, is caught below, and comes back as failureMessage with
             ' a Nothing result.
             If Not String.Equals(sourceBuilder.ConnectionString, currentBuilder.ConnectionString, StringComparison.Ordinal) Then
                 Throw New InvalidOperationException("ReportCompanyChanged")
             End If
-            Using VelratoSqlExecutor.BeginCapturedReportRead(sourceConnectionString)
+            Using SilaSqlExecutor.BeginCapturedReportRead(sourceConnectionString)
                 Dim plan As New SilaQueryPlan() With {
                     .Domain = "invoices",
                     .Measure = "invoice_detail",
                     .QueryShape = "single_lookup",
                     .Action = "print"
                 }
-                Dim table = VelratoSqlExecutor.Execute(VelratoSqlSelectBuilder.BuildInvoiceDetailForHeader(saveResult.FatoraID, saveResult.DocumentType, logContext), logContext)
+                Dim table = SilaSqlExecutor.Execute(VelratoSqlSelectBuilder.BuildInvoiceDetailForHeader(saveResult.FatoraID, saveResult.DocumentType, logContext), logContext)
                 If table Is Nothing OrElse table.Rows.Count = 0 Then
                     failureMessage = "لم أجد بيانات الفاتورة بعد الحفظ لتوليد PDF."
                     Return Nothing
                 End If
-                Dim exportResult = VelratoInvoiceDetailPdfExporter.Export(table, plan, logContext)
+                Dim exportResult = SilaInvoiceDetailPdfExporter.Export(table, plan, logContext)
                 ' An export counts as done only if the file exists on disk. Only then is the path
                 ' recorded against the invoice.
                 If exportResult IsNot Nothing AndAlso IO.File.Exists(exportResult.DocumentPath) Then
@@ -323,7 +323,7 @@ WHERE FatoraID=@fatora_id
         ' stock as balanced.
         If ShouldSkipItemBalanceUpdate(saveResult.DocumentType) Then Return True
         Try
-            Dim connectionString = VelratoSqlExecutor.GetConnectionString()
+            Dim connectionString = SilaSqlExecutor.GetConnectionString()
             Using con As New SqlConnection(connectionString)
                 con.Open()
                 Using tx = con.BeginTransaction()

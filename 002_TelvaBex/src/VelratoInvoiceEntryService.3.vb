@@ -97,7 +97,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
 
         ' Stock balances are recomputed once per distinct item and store pair on the invoice
         ' lines.
-        VelratoMarbleWaste.SynchronizeWithin(c, tx, result.FatoraID, result.DocumentType, actor)
+        SilaMarbleWaste.SynchronizeWithin(c, tx, result.FatoraID, result.DocumentType, actor)
         Dim items = ExecuteDataTable(c, tx, "SELECT DISTINCT ItemID,StoreID FROM TblFatoraHaraka WHERE FatoraID=@f AND DocumentType=@s", New SqlParameter("@f", result.FatoraID), New SqlParameter("@s", result.DocumentType))
         For Each row As DataRow In items.Rows
             RecalculateItemBalance(c, tx, CInt(row("ItemID")), CInt(row("StoreID")))

@@ -262,7 +262,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
     Private Shared Sub PostWebInvoice(c As SqlConnection, tx As SqlTransaction, result As VelratoInvoiceEntrySaveResult, actor As Integer, cashBoxId As Integer)
         ' The posting lock is taken before the context is loaded, so the posted figures are read
         ' under it.
-        VelratoInventoryAtomicOperations.AcquireInvoicePostingLock(c, tx)
+        SilaInventoryAtomicOperations.AcquireInvoicePostingLock(c, tx)
         Dim leaving As SilaInvoiceApprovalContext = LoadWebInvoicePostingContext(c, tx, result, cashBoxId)
         ' The awaiting-approval flag is cleared in the same transaction, before any journal row is
         ' written.
@@ -299,20 +299,20 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
                     line.Note)
             Next
             ' This runs once, after every row is in place.
-            VelratoInventoryAtomicOperations.RefreshJournal(result.QaidID, c, tx)
+            SilaInventoryAtomicOperations.RefreshJournal(result.QaidID, c, tx)
         ElseIf leaving.OrderLinkedPermit OrElse leaving.AwaitingPricingReceipt Then
             ' Mode 15 stamps the issue cost before its journal is removed.
-            If leaving.MainFormType = 15 Then VelratoOrderPermitPosting.StampIssueCost(c, tx, leaving.SheetId, leaving.FatoraID)
-            VelratoOrderPermitPosting.RemoveJournal(c, tx, leaving.SheetId, leaving.FatoraID, leaving.QaidID)
+            If leaving.MainFormType = 15 Then SilaOrderPermitPosting.StampIssueCost(c, tx, leaving.SheetId, leaving.FatoraID)
+            SilaOrderPermitPosting.RemoveJournal(c, tx, leaving.SheetId, leaving.FatoraID, leaving.QaidID)
             ' No journal remains for these invoices, so the result carries none.
             result.QaidID = 0
         End If
 
         If leaving.MainFormType = 1 OrElse leaving.MainFormType = 3 Then
-            VelratoMarbleWaste.SynchronizeWithin(c, tx, leaving.FatoraID, leaving.SheetId, actor)
+            SilaMarbleWaste.SynchronizeWithin(c, tx, leaving.FatoraID, leaving.SheetId, actor)
         End If
 
-        Dim touchedItems = VelratoInventoryAtomicOperations.RefreshStockScope(
+        Dim touchedItems = SilaInventoryAtomicOperations.RefreshStockScope(
             ExecuteDataTable(c,
                              tx,
                              "SELECT DISTINCT ItemID,StoreID FROM TblFatoraHaraka WHERE FatoraID=@f AND DocumentType=@s",
@@ -326,7 +326,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
             False,
             False)
         Dim averageCost = LoadProgramSettingInt(c, tx, "CostAsSarShra", 0) <> 0
-        Dim refreshed = VelratoItemCostService.RefreshItems(c, tx, touchedItems, averageCost)
+        Dim refreshed = SilaItemCostService.RefreshItems(c, tx, touchedItems, averageCost)
         ' Items are checked in ascending id, so the failure raised is the lowest failing item. Any
         ' failure aborts the posting with its message.
         For Each itemId As Long In touchedItems.OrderBy(Function(value) value)

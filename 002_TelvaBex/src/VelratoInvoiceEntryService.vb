@@ -44,7 +44,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
 
         ' The posting lock is taken before the context is loaded, so the checks below and the
         ' delete-and-reinsert all run under it within tx.
-        VelratoInventoryAtomicOperations.AcquireInvoicePostingLock(con, tx)
+        SilaInventoryAtomicOperations.AcquireInvoicePostingLock(con, tx)
 
         Dim ctx = LoadApprovalContextForUpdate(
             con,
@@ -95,7 +95,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
         Next
 
         ' Runs once, after all lines are inserted.
-        VelratoInventoryAtomicOperations.RefreshJournal(newQaidId, con, tx)
+        SilaInventoryAtomicOperations.RefreshJournal(newQaidId, con, tx)
         Return VelratoOrderRepricingJournalOutcome.Rebuilt
     End Function
 
@@ -401,7 +401,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
         Dim pendingSession As SilaPendingPlanSession = Nothing
         Dim lastError As String = ""
 
-        If Not VelratoAiSessionStore.TryGetLatestPendingPlanByChat(chatId, pendingSession, lastError) OrElse pendingSession Is Nothing Then
+        If Not SilaAiSessionStore.TryGetLatestPendingPlanByChat(chatId, pendingSession, lastError) OrElse pendingSession Is Nothing Then
             Return False
         End If
 
@@ -422,7 +422,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
 
         Dim pendingSession As SilaPendingPlanSession = Nothing
         Dim lastError As String = ""
-        If Not VelratoAiSessionStore.TryGetLatestPendingPlanByChat(chatId, pendingSession, lastError) OrElse pendingSession Is Nothing Then
+        If Not SilaAiSessionStore.TryGetLatestPendingPlanByChat(chatId, pendingSession, lastError) OrElse pendingSession Is Nothing Then
             Return False
         End If
 
@@ -441,7 +441,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
         Dim extraction = VelratoInvoiceItemInputExtractor.Extract(payload, logContext)
         If extraction Is Nothing OrElse Not extraction.Success Then
             ' A failed extraction keeps the same session alive and asks again.
-            VelratoAiSessionStore.TouchPendingPlan(pendingSession.SessionId, 0)
+            SilaAiSessionStore.TouchPendingPlan(pendingSession.SessionId, 0)
             result = SilaProcessResult.CreateNeedUserPick(
                 If(extraction Is Nothing OrElse String.IsNullOrWhiteSpace(extraction.UserMessage),
                    "لم أستطع قراءة الأصناف من هذه الرسالة. اكتب الأصناف سطراً لكل صنف.",
@@ -476,7 +476,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
                 End If
             End If
             If String.IsNullOrWhiteSpace(renameInput) Then
-                VelratoAiSessionStore.TouchPendingPlan(pendingSession.SessionId, 0)
+                SilaAiSessionStore.TouchPendingPlan(pendingSession.SessionId, 0)
                 result = SilaProcessResult.CreateNeedUserPick(
                     BuildUnresolvedItemMessage(draft.Items(missingIndex), missingIndex, False, logContext),
                     BuildItemActionKeyboard(pendingSession.SessionId, True, logContext, missingIndex, draft.Items(missingIndex).ItemText),
@@ -488,7 +488,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
             ' because ContinueDraft carries on from the draft itself.
             draft.MissingField = PendingItemRename
             draft.MissingItemIndex = missingIndex
-            VelratoAiSessionStore.RemovePendingPlan(pendingSession.SessionId)
+            SilaAiSessionStore.RemovePendingPlan(pendingSession.SessionId)
             result = ContinueDraft(chatId, draft, logContext)
             Return True
         End If
@@ -497,7 +497,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
             ApplyExtractedItems(draft, extraction, logContext)
             ' With no readable items, the store picker is shown again under the same session.
             If draft.Items Is Nothing OrElse draft.Items.Count = 0 Then
-                VelratoAiSessionStore.TouchPendingPlan(pendingSession.SessionId, 0)
+                SilaAiSessionStore.TouchPendingPlan(pendingSession.SessionId, 0)
                 Dim options = If(pendingSession.Options, New List(Of VelratoSuggestionOption)())
                 Dim keyboard = VelratoTelegramInlinePicker.BuildPicker(
                     pendingSession.SessionId,
@@ -546,7 +546,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
 
         ' The old session is removed in both outcomes below; the retry path then saves a fresh
         ' one.
-        VelratoAiSessionStore.RemovePendingPlan(pendingSession.SessionId)
+        SilaAiSessionStore.RemovePendingPlan(pendingSession.SessionId)
 
         If draft.Items Is Nothing OrElse draft.Items.Count = 0 Then
             ' The retry session is saved without options, so the user replies with text only.

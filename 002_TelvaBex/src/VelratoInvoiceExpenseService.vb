@@ -194,7 +194,7 @@ Public NotInheritable Class VelratoInvoiceExpenseService
     End Sub
 
     Public Shared Sub SaveLines(connectionString As String, invoice As Long, sheet As Long, lines As IEnumerable(Of VelratoInvoiceExpenseLine), Optional mode As SilaInvoiceExpenseAllocationMode? = Nothing, Optional expectedRows As IEnumerable(Of VelratoInvoiceExpenseLine) = Nothing)
-        VelratoBranchMode.RequireCompanionWrite(VelratoBranchHeader.Invoice, invoice, sheet)
+        VelratoBranchMode.RequireCompanionWrite(SilaBranchHeader.Invoice, invoice, sheet)
         Using con As New SqlConnection(connectionString)
             con.Open()
             Using tx = con.BeginTransaction(IsolationLevel.Serializable)
@@ -327,7 +327,7 @@ Public NotInheritable Class VelratoInvoiceExpenseService
     End Function
 
     Public Shared Sub SaveAllocationMode(connectionString As String, invoice As Long, sheet As Long, mode As SilaInvoiceExpenseAllocationMode)
-        VelratoBranchMode.RequireCompanionWrite(VelratoBranchHeader.Invoice, invoice, sheet)
+        VelratoBranchMode.RequireCompanionWrite(SilaBranchHeader.Invoice, invoice, sheet)
         Using con As New SqlConnection(connectionString)
             con.Open()
             Using tx = con.BeginTransaction(IsolationLevel.Serializable)
@@ -351,7 +351,7 @@ Public NotInheritable Class VelratoInvoiceExpenseService
     End Sub
 
     Public Shared Sub SaveAllocationPercentages(connectionString As String, invoice As Long, sheet As Long, percentages As IDictionary(Of Long, Decimal))
-        VelratoBranchMode.RequireCompanionWrite(VelratoBranchHeader.Invoice, invoice, sheet)
+        VelratoBranchMode.RequireCompanionWrite(SilaBranchHeader.Invoice, invoice, sheet)
         Using con As New SqlConnection(connectionString)
             con.Open()
             Using tx = con.BeginTransaction(IsolationLevel.Serializable)
@@ -718,7 +718,7 @@ Public NotInheritable Class VelratoInvoiceExpenseService
     Public Shared Sub RefreshInvoiceItemCosts(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, costAsLastPurchase As Boolean)
         Dim items = Query(con, tx, "SELECT DISTINCT ItemID FROM dbo.TblFatoraHaraka WHERE FatoraID=@invoice AND DocumentType=@sheet ORDER BY ItemID", invoice, sheet)
         For Each row As DataRow In items.Rows
-            Dim refresh = VelratoItemCostService.RefreshItem(con, tx, Convert.ToInt64(N(row, "ItemID")), costAsLastPurchase)
+            Dim refresh = SilaItemCostService.RefreshItem(con, tx, Convert.ToInt64(N(row, "ItemID")), costAsLastPurchase)
             If Not refresh.Success Then Throw New InvalidOperationException(refresh.ErrorMessage)
         Next
     End Sub
@@ -884,9 +884,9 @@ Public NotInheritable Class VelratoInvoiceExpenseService
             If lines.Columns.Contains("AllocationBaseCost") Then
                 baseUnitCost = N(line, "AllocationBaseCost")
             ElseIf lines.Columns.Contains("CurrSar") AndAlso line("CurrSar") IsNot DBNull.Value Then
-                baseUnitCost = VelratoItemCostService.ConvertToBaseUnitCost(N(line, "CurrSar"), currencyRate, unitRatio)
+                baseUnitCost = SilaItemCostService.ConvertToBaseUnitCost(N(line, "CurrSar"), currencyRate, unitRatio)
             Else
-                baseUnitCost = VelratoItemCostService.ConvertToBaseUnitCost(N(line, "Sar"), 1D, unitRatio)
+                baseUnitCost = SilaItemCostService.ConvertToBaseUnitCost(N(line, "Sar"), 1D, unitRatio)
             End If
             If baseUnitCost < 0D Then
                 Throw New InvalidOperationException("تكلفة الأساس لا يمكن أن تكون سالبة.")

@@ -13,7 +13,7 @@ Public NotInheritable Class VelratoInvoiceProfitCalculationService
 
     Private Shared Function IncludeMarbleCosts() As Boolean
         ' Marble costs are skipped when OBJ is Nothing or the schema is absent.
-        Return OBJ IsNot Nothing AndAlso VelratoMarbleRuntime.SchemaAvailable(OBJ.SQLconn.ConnectionString)
+        Return OBJ IsNot Nothing AndAlso SilaMarbleRuntime.SchemaAvailable(OBJ.SQLconn.ConnectionString)
     End Function
 
     ''' <summary>

@@ -29,7 +29,7 @@ Public NotInheritable Class VelratoInvoiceSidePanelPreferences
     Public Shared Function CreateKey(connectionString As String, userID As Long, sheet As Long) As String
         ' Key building is delegated to the expense panel preferences, so both panels build
         ' their keys the same way.
-        Return VelratoInvoiceExpensePanelPreferences.CreateKey(connectionString, userID, sheet)
+        Return SilaInvoiceExpensePanelPreferences.CreateKey(connectionString, userID, sheet)
     End Function
 
     ''' <summary>
@@ -80,7 +80,7 @@ Public NotInheritable Class VelratoInvoiceSidePanelPreferences
             Throw New ArgumentException("A side panel preference key is required.", NameOf(key))
         End If
 
-        VelratoSettingsStore.UpdateSettings(Sub()
+        SilaSettingsStore.UpdateSettings(Sub()
                                              ' The blob is read inside the update and the whole
                                              ' dictionary is serialized back, so entries for
                                              ' other keys are kept.
@@ -406,7 +406,7 @@ Friend NotInheritable Class VelratoInvoiceWindowPreferences
     ''' Replaces the preference document in one settings update.
     ''' </summary>
     Friend Shared Sub WriteStored(json As String)
-        VelratoSettingsStore.UpdateSettings(Sub() My.Settings.InvoiceWindowBounds = json)
+        SilaSettingsStore.UpdateSettings(Sub() My.Settings.InvoiceWindowBounds = json)
     End Sub
 
     ''' <summary>
@@ -415,7 +415,7 @@ Friend NotInheritable Class VelratoInvoiceWindowPreferences
     ''' </summary>
     Friend Shared Sub UpdateStored(transform As System.Func(Of String, String))
         ' The transform receives the current stored document, which may be empty or Nothing.
-        VelratoSettingsStore.UpdateSettings(Sub() My.Settings.InvoiceWindowBounds = transform(My.Settings.InvoiceWindowBounds))
+        SilaSettingsStore.UpdateSettings(Sub() My.Settings.InvoiceWindowBounds = transform(My.Settings.InvoiceWindowBounds))
     End Sub
 
 End Class

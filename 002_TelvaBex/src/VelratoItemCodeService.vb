@@ -44,7 +44,7 @@ Public NotInheritable Class VelratoItemCodeService
         Dim code As String
         ' Numbers whose code already exists in TblItem are skipped until a free code is found.
         Do
-            code = VelratoItemMasterCore.FormatSeriesCode(prefix, nextNumber, digitCount, suffix)
+            code = SilaItemMasterCore.FormatSeriesCode(prefix, nextNumber, digitCount, suffix)
             If Not ItemCodeExists(code, connection, transaction) Then Exit Do
             ' This check comes before the increment, so the addition cannot overflow.
             If nextNumber = Long.MaxValue Then
@@ -84,7 +84,7 @@ Public NotInheritable Class VelratoItemCodeService
                                               transaction As SqlTransaction,
                                               Optional itemId As Long? = Nothing) As VelratoItemCodeValidationResult
         ValidateDatabaseContext(connection, transaction)
-        Dim validation As VelratoItemCodeValidationResult = VelratoItemMasterCore.ValidateItemCode(code)
+        Dim validation As VelratoItemCodeValidationResult = SilaItemMasterCore.ValidateItemCode(code)
         If Not validation.IsValid Then Return validation
 
         ' ORDER BY makes the reported conflict the lowest matching ItemID.

@@ -98,7 +98,7 @@ Public NotInheritable Class VelratoItemCreationService
         End Using
         ' The row's current group and classification IDs are passed here, while the create path
         ' passes Nothing for both.
-        Dim filterResolution As VelratoItemFilterDimensionResolution = VelratoItemFilterDimensionService.ResolveOrCreate(request.ItemFilterGroupID, request.ItemFilterGroupName, request.ItemFilterClassificationID, request.ItemFilterClassificationName, request.SaveUser, connection, transaction, False, existingGroupID, existingClassificationID)
+        Dim filterResolution As VelratoItemFilterDimensionResolution = SilaItemFilterDimensionService.ResolveOrCreate(request.ItemFilterGroupID, request.ItemFilterGroupName, request.ItemFilterClassificationID, request.ItemFilterClassificationName, request.SaveUser, connection, transaction, False, existingGroupID, existingClassificationID)
         Dim values As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
         MergeUpdateValues(values, request.ItemValues)
         ' These are assigned after MergeUpdateValues, so only the resolved IDs are written,
@@ -171,7 +171,7 @@ Public NotInheritable Class VelratoItemCreationService
 
         ' A blank code takes the next code from the series. A typed code needs a series that
         ' allows manual entry and must pass the code validation.
-        Dim itemCode As String = VelratoItemMasterCore.NormalizeItemCode(request.ItemCode)
+        Dim itemCode As String = SilaItemMasterCore.NormalizeItemCode(request.ItemCode)
         If itemCode = "" Then
             Try
                 itemCode = VelratoItemCodeService.ReserveNextCode(seriesID, connection, transaction)
@@ -341,7 +341,7 @@ Public NotInheritable Class VelratoItemCreationService
     ''' Creation has no existing row, so both existing IDs are Nothing.
     ''' </summary>
     Private Shared Function ResolveFilterDimensions(ByVal request As VelratoItemCreationRequest, ByVal connection As SqlConnection, ByVal transaction As SqlTransaction) As VelratoItemFilterDimensionResolution
-        Return VelratoItemFilterDimensionService.ResolveOrCreate(
+        Return SilaItemFilterDimensionService.ResolveOrCreate(
             request.ItemFilterGroupID,
             request.ItemFilterGroupName,
             request.ItemFilterClassificationID,
@@ -593,7 +593,7 @@ Public NotInheritable Class VelratoItemCreationService
     ''' the same form that is stored.
     ''' </summary>
     Private Shared Function NormalizeText(ByVal value As String) As String
-        Return VelratoItemMasterCore.NormalizeLegacyDisplayName(value)
+        Return SilaItemMasterCore.NormalizeLegacyDisplayName(value)
     End Function
 
     Private Shared Function MapUnexpectedFailure(ByVal ex As Exception) As VelratoItemCreationResult

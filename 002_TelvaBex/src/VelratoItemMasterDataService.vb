@@ -1189,7 +1189,7 @@ ORDER BY c.Depth OPTION(MAXRECURSION 200);", connection, transaction)
     End Function
 
     Private Shared Function NormalizeName(ByVal value As String) As String
-        Return VelratoItemMasterCore.NormalizeLegacyDisplayName(value)
+        Return SilaItemMasterCore.NormalizeLegacyDisplayName(value)
     End Function
 
     ''' <summary>

@@ -28,7 +28,7 @@ Friend NotInheritable Class VelratoItemStockProvider
         meta.Dimensions.Add(New SilaReportFieldMetadata With {.Key = "item_type", .Caption = "طبيعة الصنف", .Type = "text"})
         meta.Measures.Add(New SilaReportFieldMetadata With {.Key = "quantity", .Caption = "الكمية بالوحدة الأساسية", .Type = "number", .Aggregates = {"sum"}.ToList(), .Unit = "base"})
         meta.Measures.Add(New SilaReportFieldMetadata With {.Key = "reorder_level", .Caption = "حد الطلب", .Type = "number", .Aggregates = {"max"}.ToList(), .Unit = "base"})
-        If VelratoInventoryReportQueryPolicy.CanViewAmounts() Then
+        If SilaInventoryReportQueryPolicy.CanViewAmounts() Then
             meta.Measures.Add(New SilaReportFieldMetadata With {.Key = "sale_price", .Caption = "سعر البيع بعملة الصنف", .Type = "number", .Aggregates = {"min", "max"}.ToList(), .Currency = "document"})
         Else
             meta.Notes.Add("سعر البيع مخفي لعدم صلاحية عرض المبالغ.")
@@ -59,12 +59,12 @@ Friend NotInheritable Class VelratoItemStockProvider
         sb.Append("SUM(ISNULL(b.StoreMelsavel,0)) AS quantity, MAX(ISNULL(a.ItemMelsavelLow,0)) AS reorder_level")
         ' Must stay in step with Describe: both test the same policy, so sale_price is only
         ' selected when it is also advertised as a measure.
-        If VelratoInventoryReportQueryPolicy.CanViewAmounts() Then sb.Append(", MAX(ISNULL(a.ItemSar,0)) AS sale_price")
+        If SilaInventoryReportQueryPolicy.CanViewAmounts() Then sb.Append(", MAX(ISNULL(a.ItemSar,0)) AS sale_price")
         sb.Append(" FROM dbo.TblItem a JOIN dbo.TblStoreItem b ON a.ItemID=b.ItemID ")
         ' StoreID > 0 plus the EXISTS test keep only balances whose store is an existing row in
         ' TblStore.
         sb.Append("WHERE ISNULL(a.Del,0)<>1 AND a.ItemType<>1 AND a.ItemType<>4 AND b.StoreID>0 AND EXISTS(SELECT 1 FROM dbo.TblStore validReportStore WHERE validReportStore.StoreID=b.StoreID)")
-        sb.Append(VelratoItemMasterQueryHelper.StandardItemFilter(ctx.Source, "a"))
+        sb.Append(SilaItemMasterQueryHelper.StandardItemFilter(ctx.Source, "a"))
 
         Dim ps As New List(Of SqlParameter)()
         Dim urow As DataRow = ctx.UserRow

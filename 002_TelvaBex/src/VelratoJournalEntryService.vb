@@ -162,7 +162,7 @@ Public NotInheritable Class VelratoJournalEntryService
         Dim sessionId = If(parts(1), "").Trim()
         Dim pending As SilaPendingPlanSession = Nothing
         Dim errors As String = ""
-        If Not VelratoAiSessionStore.TryGetPendingPlan(sessionId, chatId, pending, errors) OrElse pending Is Nothing Then
+        If Not SilaAiSessionStore.TryGetPendingPlan(sessionId, chatId, pending, errors) OrElse pending Is Nothing Then
             Return SilaProcessResult.CreateFailure("انتهت جلسة القيد. أرسل القيد مرة أخرى.", "")
         End If
 
@@ -170,13 +170,13 @@ Public NotInheritable Class VelratoJournalEntryService
         ' longer deserializes is discarded.
         Dim draft = DeserializeDraft(pending.PendingPlanJson)
         If draft Is Nothing Then
-            VelratoAiSessionStore.RemovePendingPlan(sessionId)
+            SilaAiSessionStore.RemovePendingPlan(sessionId)
             Return SilaProcessResult.CreateFailure("تعذر استرجاع مسودة القيد.", "")
         End If
 
         Select Case action
             Case "journal_cancel", ShortCancelAction
-                VelratoAiSessionStore.RemovePendingPlan(sessionId)
+                SilaAiSessionStore.RemovePendingPlan(sessionId)
                 Return SilaProcessResult.CreateSuccess("تم إلغاء مسودة القيد المالي.", "", 0, "", "", "", "", "application/pdf")
             Case "journal_edit"
                 SaveDraftSession(chatId, draft, PendingEdit, Nothing)
@@ -225,12 +225,12 @@ Public NotInheritable Class VelratoJournalEntryService
                     Dim saveResult = SaveDraft(draft, postNow, logContext)
                     ' The pending session is removed only after a successful save, so a failed
                     ' save keeps the confirmation buttons usable.
-                    VelratoAiSessionStore.RemovePendingPlan(sessionId)
+                    SilaAiSessionStore.RemovePendingPlan(sessionId)
                     Dim updateFailure = ""
                     ' Balances are refreshed only when posting; an unposted save leaves them
                     ' alone here.
                     If postNow Then UpdateAccountBalancesAfterCommit(saveResult, logContext, updateFailure)
-                    VelratoUserHistoryService.WriteJournalEntrySaved(draft, saveResult, logContext)
+                    SilaUserHistoryService.WriteJournalEntrySaved(draft, saveResult, logContext)
 
                     Dim msg As New StringBuilder()
                     msg.AppendLine(If(postNow, "تم حفظ وترحيل القيد المالي بنجاح.", "تم حفظ القيد المالي كغير مرحّل بنجاح."))
@@ -270,7 +270,7 @@ Public NotInheritable Class VelratoJournalEntryService
         If pending Is Nothing Then Return SilaProcessResult.CreateFailure("انتهت جلسة الاختيار.", "")
         Dim draft = DeserializeDraft(pending.PendingPlanJson)
         If draft Is Nothing Then
-            VelratoAiSessionStore.RemovePendingPlan(pending.SessionId)
+            SilaAiSessionStore.RemovePendingPlan(pending.SessionId)
             Return SilaProcessResult.CreateFailure("تعذر استرجاع مسودة القيد.", "")
         End If
 
@@ -278,7 +278,7 @@ Public NotInheritable Class VelratoJournalEntryService
             Case PendingSheet
                 ' Permission is checked on the raw id before loading. LoadJournalSheetById
                 ' also goes through the permission-filtered sheet list.
-                If Not VelratoPermissionService.CanUseSheetForCurrentContext(entityId, logContext) Then
+                If Not SilaPermissionService.CanUseSheetForCurrentContext(entityId, logContext) Then
                     Return SilaProcessResult.CreateFailure("لا تملك صلاحية استخدام دفتر القيود المحدد.", "")
                 End If
 
@@ -319,7 +319,7 @@ Public NotInheritable Class VelratoJournalEntryService
                     Return SilaProcessResult.CreateFailure("تعذر تحديد سطر الحساب المطلوب إنشاؤه.", "")
                 End If
 
-                Dim parent = VelratoAccountEntryService.LoadParent(entityId, logContext)
+                Dim parent = SilaAccountEntryService.LoadParent(entityId, logContext)
                 If parent Is Nothing OrElse parent.TreeId <= 0 Then
                     Return SilaProcessResult.CreateFailure("الحساب الأب المختار غير متاح.", "")
                 End If
@@ -364,7 +364,7 @@ Public NotInheritable Class VelratoJournalEntryService
 
         Dim pending As SilaPendingPlanSession = Nothing
         Dim errors As String = ""
-        If Not VelratoAiSessionStore.TryGetLatestPendingPlanByChat(chatId, pending, errors) OrElse pending Is Nothing Then
+        If Not SilaAiSessionStore.TryGetLatestPendingPlanByChat(chatId, pending, errors) OrElse pending Is Nothing Then
             Return False
         End If
         If Not IsJournalDraftPendingType(pending.PendingEntityType) Then Return False
@@ -405,7 +405,7 @@ Public NotInheritable Class VelratoJournalEntryService
                 ' In the confirmation stage only an exact cancel word is acted on here. Any
                 ' other text re-runs the flow and shows the confirmation again.
                 If IsCancelText(userText) Then
-                    VelratoAiSessionStore.RemovePendingPlan(pending.SessionId)
+                    SilaAiSessionStore.RemovePendingPlan(pending.SessionId)
                     result = SilaProcessResult.CreateSuccess("تم إلغاء مسودة القيد المالي.", "", 0, "", "", "", "", "application/pdf")
                     Return True
                 End If
@@ -430,7 +430,7 @@ Public NotInheritable Class VelratoJournalEntryService
             If sheets.Count = 0 Then Return SilaProcessResult.CreateFailure("لا يوجد دفتر قيود مالية متاح لهذا المستخدم.", "")
             ' A single visible sheet is taken as is. On web turns PickDefaultJournalSheet may
             ' choose one. Otherwise, or when it returns Nothing, the user picks from a list.
-            Dim defaultSheet As SilaJournalSheetInfo = If(sheets.Count = 1, sheets(0), (If(VelratoAssistantGateway.IsWebTurn, PickDefaultJournalSheet(sheets, draft.OriginalText), Nothing)))
+            Dim defaultSheet As SilaJournalSheetInfo = If(sheets.Count = 1, sheets(0), (If(SilaAssistantGateway.IsWebTurn, PickDefaultJournalSheet(sheets, draft.OriginalText), Nothing)))
             If defaultSheet IsNot Nothing Then
                 draft.SheetId = defaultSheet.SheetId
                 draft.SheetName = defaultSheet.SheetName
@@ -472,14 +472,14 @@ Public NotInheritable Class VelratoJournalEntryService
                 Dim label = If(String.Equals(line.Side, "debit", StringComparison.OrdinalIgnoreCase), "اختر الحساب المدين:", "اختر الحساب الدائن:")
                 ' Lines flagged PreferCreateAccount get a picker with an extra create button,
                 ' but only for users allowed to create accounts.
-                Dim markup = If(line.PreferCreateAccount AndAlso VelratoAccountEntryService.CanCreateAccounts(logContext),
+                Dim markup = If(line.PreferCreateAccount AndAlso SilaAccountEntryService.CanCreateAccounts(logContext),
                     BuildAccountPickerWithCreateButton(session.SessionId, options, logContext),
                     VelratoTelegramInlinePicker.BuildPicker(session.SessionId, PendingAccount, options, logContext))
                 ' When no leaf account matches, the user is offered account creation if
                 ' allowed and there is account text; otherwise the user is asked for a correct
                 ' name.
                 If options.Count = 0 Then
-                    If VelratoAccountEntryService.CanCreateAccounts(logContext) AndAlso
+                    If SilaAccountEntryService.CanCreateAccounts(logContext) AndAlso
                        Not String.IsNullOrWhiteSpace(line.AccountText) Then
                         Dim createButtons As New List(Of InlineKeyboardButton()) From {
                             New InlineKeyboardButton() {VelratoTelegramInlinePicker.BuildCallbackButton("إنشاء حساب جديد", "jca|" & session.SessionId & "|a|0", logContext)},
@@ -493,7 +493,7 @@ Public NotInheritable Class VelratoJournalEntryService
                     Return SilaProcessResult.CreateSuccess(label & vbCrLf &
                                                           "لم أجد حساباً تحليلياً مطابقاً لـ «" & line.AccountText & "». اكتب اسم الحساب الصحيح.", "", 0, "", "", "", "", "application/pdf")
                 End If
-                If line.PreferCreateAccount AndAlso VelratoAccountEntryService.CanCreateAccounts(logContext) Then
+                If line.PreferCreateAccount AndAlso SilaAccountEntryService.CanCreateAccounts(logContext) Then
                     Return SilaProcessResult.CreateNeedUserPick(label & vbCrLf &
                                                                "وجدت حسابات قريبة، لكن الطلب يبدو حساباً جديداً: «" & line.AccountText & "»." & vbCrLf &
                                                                "اختر حساباً موجوداً أو اضغط إنشاء حساب جديد.",
@@ -725,12 +725,12 @@ Public NotInheritable Class VelratoJournalEntryService
         Dim text = CleanAccountText(term)
         If text = "" Then Return result
 
-        Dim connectionString = VelratoSqlExecutor.GetConnectionString()
+        Dim connectionString = SilaSqlExecutor.GetConnectionString()
         If String.IsNullOrWhiteSpace(connectionString) Then Return result
-        Dim visibilityCondition = VelratoPermissionService.BuildCurrentTreeVisibilityCondition("a", logContext)
+        Dim visibilityCondition = SilaPermissionService.BuildCurrentTreeVisibilityCondition("a", logContext)
         Dim safeGroupHint = CleanAccountText(groupHint)
-        Dim aDeletePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblTree", "a", "Del")
-        Dim childDeletePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblTree", "child", "Del")
+        Dim aDeletePredicate = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblTree", "a", "Del")
+        Dim childDeletePredicate = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblTree", "child", "Del")
         Dim childExistsCondition = "child.TreeParentID=a.TreeID"
         ' The soft-delete predicate is "1 = 1" when the table has no Del column, and only a
         ' real predicate is appended. Deleted children therefore do not make an account a
@@ -746,15 +746,15 @@ Public NotInheritable Class VelratoJournalEntryService
                   "a.TreeID, a.TreeNum, a.TreeName, " &
                   "COALESCE(NULLIF(v.TreeName_3,N''), NULLIF(v.TreeName_2,N''), NULLIF(v.TreeName_1,N''), N'') AS TreeParentName, " &
                   "CASE WHEN EXISTS (SELECT 1 FROM TblTree child WHERE " & childExistsCondition & ") THEN 0 ELSE 1 END AS IsLeaf, " &
-                  "CASE WHEN " & VelratoTreeResolver.SqlNameExpr("a.TreeName") & "=" & VelratoTreeResolver.SqlNameExpr("@term") & " OR a.TreeNum=@term THEN 100 " &
-                  "WHEN " & VelratoTreeResolver.SqlNameExpr("a.TreeName") & " LIKE " & VelratoTreeResolver.SqlNameExpr("@term") & " + N'%' THEN 80 " &
-                  "WHEN " & VelratoTreeResolver.SqlNameExpr("a.TreeName") & " LIKE N'%' + " & VelratoTreeResolver.SqlNameExpr("@term") & " + N'%' THEN 60 " &
+                  "CASE WHEN " & SilaTreeResolver.SqlNameExpr("a.TreeName") & "=" & SilaTreeResolver.SqlNameExpr("@term") & " OR a.TreeNum=@term THEN 100 " &
+                  "WHEN " & SilaTreeResolver.SqlNameExpr("a.TreeName") & " LIKE " & SilaTreeResolver.SqlNameExpr("@term") & " + N'%' THEN 80 " &
+                  "WHEN " & SilaTreeResolver.SqlNameExpr("a.TreeName") & " LIKE N'%' + " & SilaTreeResolver.SqlNameExpr("@term") & " + N'%' THEN 60 " &
                   "WHEN @hint<>N'' AND (" & hintContainsCondition & ") THEN 45 ELSE 10 END AS MatchScore " &
                   "FROM TblTree a WITH (NOLOCK) " &
                   "LEFT JOIN ViewTree v WITH (NOLOCK) ON v.TreeID=a.TreeID " &
                   "WHERE " & aDeletePredicate & " "
         If visibilityCondition <> "" Then sql &= " AND " & visibilityCondition
-        sql &= " AND (" & VelratoTreeResolver.SqlNameExpr("a.TreeName") & " LIKE N'%' + " & VelratoTreeResolver.SqlNameExpr("@term") & " + N'%' OR a.TreeNum LIKE @contains " &
+        sql &= " AND (" & SilaTreeResolver.SqlNameExpr("a.TreeName") & " LIKE N'%' + " & SilaTreeResolver.SqlNameExpr("@term") & " + N'%' OR a.TreeNum LIKE @contains " &
                "OR ISNULL(v.TreeName_1,N'') LIKE @contains OR ISNULL(v.TreeName_2,N'') LIKE @contains OR ISNULL(v.TreeName_3,N'') LIKE @contains " &
                "OR (@hint<>N'' AND (" & hintContainsCondition & "))) " &
                "ORDER BY MatchScore DESC, a.TreeNum, a.TreeName"
@@ -773,7 +773,7 @@ Public NotInheritable Class VelratoJournalEntryService
                         Dim account As New SilaJournalAccountInfo With {
                             .TreeId = SafeReaderInt(dr, "TreeID"),
                             .TreeNum = SafeReaderString(dr, "TreeNum"),
-                            .TreeName = VelratoTreeResolver.OneLine(SafeReaderString(dr, "TreeName")),
+                            .TreeName = SilaTreeResolver.OneLine(SafeReaderString(dr, "TreeName")),
                             .TreeParentName = SafeReaderString(dr, "TreeParentName"),
                             .IsLeaf = SafeReaderInt(dr, "IsLeaf") <> 0
                         }
@@ -792,12 +792,12 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' </summary>
     Private Shared Function LoadAccountById(treeId As Integer, logContext As SilaAiLogContext) As SilaJournalAccountInfo
         If treeId <= 0 Then Return Nothing
-        Dim connectionString = VelratoSqlExecutor.GetConnectionString()
+        Dim connectionString = SilaSqlExecutor.GetConnectionString()
         If String.IsNullOrWhiteSpace(connectionString) Then Return Nothing
         Using con As New SqlConnection(connectionString)
             con.Open()
-            Dim aDeletePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblTree", "a", "Del")
-            Dim childDeletePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblTree", "child", "Del")
+            Dim aDeletePredicate = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblTree", "a", "Del")
+            Dim childDeletePredicate = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblTree", "child", "Del")
             Dim childExistsCondition = "child.TreeParentID=a.TreeID"
             If childDeletePredicate <> "1 = 1" Then childExistsCondition &= " AND " & childDeletePredicate
             Dim sql = "SELECT TOP 1 a.TreeID, a.TreeNum, a.TreeName, " &
@@ -813,7 +813,7 @@ Public NotInheritable Class VelratoJournalEntryService
                     Return New SilaJournalAccountInfo With {
                         .TreeId = SafeReaderInt(dr, "TreeID"),
                         .TreeNum = SafeReaderString(dr, "TreeNum"),
-                        .TreeName = VelratoTreeResolver.OneLine(SafeReaderString(dr, "TreeName")),
+                        .TreeName = SilaTreeResolver.OneLine(SafeReaderString(dr, "TreeName")),
                         .TreeParentName = SafeReaderString(dr, "TreeParentName"),
                         .IsLeaf = SafeReaderInt(dr, "IsLeaf") <> 0
                     }
@@ -845,7 +845,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' </summary>
     Private Shared Function LoadJournalSheets(logContext As SilaAiLogContext) As List(Of SilaJournalSheetInfo)
         Dim result As New List(Of SilaJournalSheetInfo)
-        Dim connectionString = VelratoSqlExecutor.GetConnectionString()
+        Dim connectionString = SilaSqlExecutor.GetConnectionString()
         If String.IsNullOrWhiteSpace(connectionString) Then Return result
 
         Dim documentType = 11
@@ -862,7 +862,7 @@ Public NotInheritable Class VelratoJournalEntryService
             End Using
         End Using
 
-        table = VelratoPermissionService.FilterSheetRows(table, logContext)
+        table = SilaPermissionService.FilterSheetRows(table, logContext)
         Dim availableDocumentTypes As New List(Of Integer)
         For Each row As DataRow In table.Rows
             availableDocumentTypes.Add(SafeRowInt(row, "DocumentType"))
@@ -900,13 +900,13 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' rolls back all three and rethrows.
     ''' </summary>
     Private Shared Function SaveDraft(draft As SilaJournalEntryDraft, postNow As Boolean, logContext As SilaAiLogContext) As SilaJournalEntrySaveResult
-        Dim connectionString = VelratoSqlExecutor.GetConnectionString()
+        Dim connectionString = SilaSqlExecutor.GetConnectionString()
         If String.IsNullOrWhiteSpace(connectionString) Then Throw New Exception("تعذر قراءة اتصال قاعدة البيانات.")
 
         ' DocumentType on the result carries the sheet id, which the PDF export uses later.
         Dim result As New SilaJournalEntrySaveResult With {.DocumentType = draft.SheetId, .Posted = postNow}
         Dim userId = SafeCurrentUserId()
-        VelratoUserHistoryService.LogUserContextAppliedToSave("journal_entry", userId, logContext)
+        SilaUserHistoryService.LogUserContextAppliedToSave("journal_entry", userId, logContext)
         Dim nowTime = DateTime.Now
         NormalizeJournalDraftNote(draft, draft.OriginalText, logContext)
         Dim cleanNote = CleanJournalNote(draft.Note)
@@ -1028,7 +1028,7 @@ Public NotInheritable Class VelratoJournalEntryService
         End If
 
         Try
-            Dim result = VelratoJournalEntryPdfExporter.Export(saveResult.QaidID, saveResult.DocumentType, logContext)
+            Dim result = SilaJournalEntryPdfExporter.Export(saveResult.QaidID, saveResult.DocumentType, logContext)
             If result IsNot Nothing AndAlso File.Exists(result.DocumentPath) Then
                 Dim info As New FileInfo(result.DocumentPath)
                 If info.Length > 0 Then Return result
@@ -1192,7 +1192,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' used.
     ''' </summary>
     Private Shared Function PromptJournalAccountParent(chatId As Long, draft As SilaJournalEntryDraft, logContext As SilaAiLogContext, Optional forceManualChoice As Boolean = False) As SilaProcessResult
-        If Not VelratoAccountEntryService.CanCreateAccounts(logContext) Then
+        If Not SilaAccountEntryService.CanCreateAccounts(logContext) Then
             Return SilaProcessResult.CreateFailure("لا تملك صلاحية إنشاء حساب جديد في دليل الحسابات.", "")
         End If
 
@@ -1207,14 +1207,14 @@ Public NotInheritable Class VelratoJournalEntryService
         draft.PendingCreateAccountName = CleanAccountText(draft.Lines(lineIndex).AccountText)
         If draft.PendingCreateAccountName = "" Then Return SilaProcessResult.CreateFailure("اسم الحساب الجديد غير واضح.", "")
 
-        Dim placement = VelratoChartAccountPlacementService.Resolve(draft.PendingCreateAccountName, draft.Lines(lineIndex).AccountGroupHint, logContext)
+        Dim placement = SilaChartAccountPlacementService.Resolve(draft.PendingCreateAccountName, draft.Lines(lineIndex).AccountGroupHint, logContext)
         Dim parents As List(Of SilaAccountParentInfo) = Nothing
         If placement IsNot Nothing AndAlso placement.Candidates IsNot Nothing AndAlso placement.Candidates.Count > 0 Then
             parents = placement.Candidates
         ElseIf placement IsNot Nothing AndAlso placement.IsHandled Then
             parents = New List(Of SilaAccountParentInfo)
         Else
-            parents = VelratoAccountEntryService.FindSuggestedParentsForAccount(draft.PendingCreateAccountName, draft.Lines(lineIndex).AccountGroupHint, logContext)
+            parents = SilaAccountEntryService.FindSuggestedParentsForAccount(draft.PendingCreateAccountName, draft.Lines(lineIndex).AccountGroupHint, logContext)
         End If
 
         ' forceManualChoice, set by the change-place button, skips every automatic pick here
@@ -1224,7 +1224,7 @@ Public NotInheritable Class VelratoJournalEntryService
         If placement IsNot Nothing AndAlso placement.TargetParent IsNot Nothing AndAlso placement.TargetParent.TreeId > 0 AndAlso Not forceManualChoice Then
             If ShouldAutoSelectPlacement(placement) Then
                 Dim message = "تم اختيار مكان إنشاء الحساب حسب التصنيف المحاسبي ومسار دليل الحسابات."
-                VelratoAiRuntimeLogger.WriteRuntimeEvent(
+                SilaAiRuntimeLogger.WriteRuntimeEvent(
                     "ACCOUNT_PLACEMENT_SELECTED",
                     message,
                     New Dictionary(Of String, Object) From {
@@ -1243,7 +1243,7 @@ Public NotInheritable Class VelratoJournalEntryService
             End If
 
             Dim rejectMessage = "رفض اختيار مكان إنشاء الحساب تلقائياً لانخفاض الثقة أو عدم اكتمال المسار."
-            VelratoAiRuntimeLogger.WriteRuntimeEvent(
+            SilaAiRuntimeLogger.WriteRuntimeEvent(
                 "ACCOUNT_PLACEMENT_REJECTED",
                 rejectMessage,
                 New Dictionary(Of String, Object) From {
@@ -1264,7 +1264,7 @@ Public NotInheritable Class VelratoJournalEntryService
            (placement Is Nothing OrElse Not placement.IsHandled) Then
             Dim bestParent = parents(0)
             If ShouldAutoSelectParent(bestParent, draft.PendingCreateAccountName, draft.Lines(lineIndex).AccountGroupHint) Then
-                VelratoAiRuntimeLogger.WriteRuntimeEvent(
+                SilaAiRuntimeLogger.WriteRuntimeEvent(
                     "JOURNAL_ACCOUNT_PARENT_AUTO_SELECTED",
                     "تم اختيار الحساب الأب تلقائياً لمسودة قيد Telegram.",
                     New Dictionary(Of String, Object) From {
@@ -1278,7 +1278,7 @@ Public NotInheritable Class VelratoJournalEntryService
                 Return PromptJournalAccountCreateConfirmation(chatId, draft, bestParent, logContext, True, bestParent.Score, Nothing)
             End If
 
-            VelratoAiRuntimeLogger.WriteRuntimeEvent(
+            SilaAiRuntimeLogger.WriteRuntimeEvent(
                 "JOURNAL_ACCOUNT_PARENT_LOW_CONFIDENCE",
                 "لم تكن ثقة اختيار الحساب الأب كافية للإنشاء التلقائي.",
                 New Dictionary(Of String, Object) From {
@@ -1349,7 +1349,7 @@ Public NotInheritable Class VelratoJournalEntryService
         End If
         sb.Append("لن يتم إنشاء الحساب إلا بعد ضغط تأكيد إنشاء الحساب.")
 
-        VelratoAiRuntimeLogger.WriteRuntimeEvent(
+        SilaAiRuntimeLogger.WriteRuntimeEvent(
             "JOURNAL_ACCOUNT_CREATE_CONFIRMATION_READY",
             "تم تجهيز تأكيد إنشاء حساب جديد من مسودة قيد Telegram.",
             New Dictionary(Of String, Object) From {
@@ -1374,7 +1374,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' account and any group allow both debit and credit and take the parent's TreeType.
     ''' </summary>
     Private Shared Function CreatePendingJournalAccount(chatId As Long, draft As SilaJournalEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
-        If Not VelratoAccountEntryService.CanCreateAccounts(logContext) Then
+        If Not SilaAccountEntryService.CanCreateAccounts(logContext) Then
             Return SilaProcessResult.CreateFailure("لا تملك صلاحية إنشاء حساب جديد في دليل الحسابات.", "")
         End If
 
@@ -1389,14 +1389,14 @@ Public NotInheritable Class VelratoJournalEntryService
         If draft.PendingCreateParentTreeId <= 0 Then Return SilaProcessResult.CreateFailure("يجب اختيار الحساب الأب قبل إنشاء الحساب.", "")
 
         Try
-            Dim parent = VelratoAccountEntryService.LoadParent(draft.PendingCreateParentTreeId, logContext)
+            Dim parent = SilaAccountEntryService.LoadParent(draft.PendingCreateParentTreeId, logContext)
             If parent Is Nothing OrElse parent.TreeId <= 0 Then
                 Return SilaProcessResult.CreateFailure("الحساب الأب المختار غير متاح.", "")
             End If
 
             Dim intermediateGroupName = CleanAccountText(draft.PendingCreateIntermediateGroupName)
             If intermediateGroupName <> "" Then
-                Dim groupDraft As New VelratoAccountCreateDraft With {
+                Dim groupDraft As New SilaAccountCreateDraft With {
                     .ChatId = chatId,
                     .AccountName = intermediateGroupName,
                     .ParentTreeId = parent.TreeId,
@@ -1406,7 +1406,7 @@ Public NotInheritable Class VelratoJournalEntryService
                     .IsMa = True,
                     .IsDa = True
                 }
-                VelratoAiRuntimeLogger.WriteRuntimeEvent(
+                SilaAiRuntimeLogger.WriteRuntimeEvent(
                     "JOURNAL_ACCOUNT_CREATE_ATTEMPT",
                     "محاولة إنشاء مجموعة وسيطة من مسودة قيد Telegram.",
                     New Dictionary(Of String, Object) From {
@@ -1420,17 +1420,17 @@ Public NotInheritable Class VelratoJournalEntryService
                         {"is_intermediate_group", True}
                     }
                 )
-                Dim createdParentGroup = VelratoAccountEntryService.SaveAccount(groupDraft, logContext)
+                Dim createdParentGroup = SilaAccountEntryService.SaveAccount(groupDraft, logContext)
                 If createdParentGroup Is Nothing OrElse createdParentGroup.TreeId <= 0 Then
                     Return SilaProcessResult.CreateFailure("تعذر إنشاء المجموعة الوسيطة في دليل الحسابات.", "")
                 End If
-                parent = VelratoAccountEntryService.LoadParent(createdParentGroup.TreeId, logContext)
+                parent = SilaAccountEntryService.LoadParent(createdParentGroup.TreeId, logContext)
                 If parent Is Nothing OrElse parent.TreeId <= 0 Then
                     Return SilaProcessResult.CreateFailure("تم إنشاء المجموعة الوسيطة لكن تعذر تحميلها.", "")
                 End If
             End If
 
-            Dim accountDraft As New VelratoAccountCreateDraft With {
+            Dim accountDraft As New SilaAccountCreateDraft With {
                 .ChatId = chatId,
                 .AccountName = accountName,
                 .ParentTreeId = parent.TreeId,
@@ -1440,7 +1440,7 @@ Public NotInheritable Class VelratoJournalEntryService
                 .IsMa = True,
                 .IsDa = True
             }
-            VelratoAiRuntimeLogger.WriteRuntimeEvent(
+            SilaAiRuntimeLogger.WriteRuntimeEvent(
                 "JOURNAL_ACCOUNT_CREATE_ATTEMPT",
                 "محاولة إنشاء حساب جديد من مسودة قيد Telegram.",
                 New Dictionary(Of String, Object) From {
@@ -1451,13 +1451,13 @@ Public NotInheritable Class VelratoJournalEntryService
                     {"parent_name", parent.TreeName},
                     {"tree_type", parent.TreeType},
                     {"line_index", lineIndex},
-                    {"can_create_accounts", VelratoAccountEntryService.CanCreateAccounts(logContext)},
+                    {"can_create_accounts", SilaAccountEntryService.CanCreateAccounts(logContext)},
                     {"intermediate_group", intermediateGroupName},
                     {"placement_class", draft.PendingCreatePlacementClass},
                     {"path", draft.PendingCreatePathPreview}
                 }
             )
-            Dim result = VelratoAccountEntryService.SaveAccount(accountDraft, logContext)
+            Dim result = SilaAccountEntryService.SaveAccount(accountDraft, logContext)
             If result Is Nothing OrElse result.TreeId <= 0 Then
                 Return SilaProcessResult.CreateFailure("تعذر إنشاء الحساب الجديد.", "")
             End If
@@ -1485,7 +1485,7 @@ Public NotInheritable Class VelratoJournalEntryService
             draft.PendingCreateIntermediateGroupName = ""
             draft.PendingCreatePathPreview = ""
             draft.PendingCreatePlacementClass = ""
-            VelratoAiRuntimeLogger.WriteRuntimeEvent(
+            SilaAiRuntimeLogger.WriteRuntimeEvent(
                 "JOURNAL_ACCOUNT_CREATED_FROM_DRAFT",
                 "تم إنشاء حساب جديد من مسودة قيد Telegram.",
                 New Dictionary(Of String, Object) From {
@@ -1502,7 +1502,7 @@ Public NotInheritable Class VelratoJournalEntryService
             )
             Return ContinueDraft(chatId, draft, logContext)
         Catch ex As Exception
-            VelratoAiRuntimeLogger.WriteRuntimeEvent(
+            SilaAiRuntimeLogger.WriteRuntimeEvent(
                 "JOURNAL_ACCOUNT_CREATE_FAILED",
                 ex.Message,
                 New Dictionary(Of String, Object) From {
@@ -1704,7 +1704,7 @@ Public NotInheritable Class VelratoJournalEntryService
         }
         ' An absent option list is stored as empty, which FindOption treats as no match.
         session.Options = If(options, New List(Of VelratoSuggestionOption))
-        VelratoAiSessionStore.SavePendingPlan(session)
+        SilaAiSessionStore.SavePendingPlan(session)
         Return session
     End Function
 
@@ -1863,7 +1863,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' </summary>
     Private Shared Function UserCanCreateJournal(logContext As SilaAiLogContext) As Boolean
         Dim session As SilaTelegramAuthSession = Nothing
-        If Not VelratoPermissionService.TryGetCurrentSession(session, logContext) Then Return False
+        If Not SilaPermissionService.TryGetCurrentSession(session, logContext) Then Return False
         Return LoadJournalSheets(logContext).Count > 0
     End Function
 
@@ -1988,7 +1988,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' preposition is dropped.
     ''' </summary>
     Private Shared Function CleanAccountText(text As String) As String
-        Dim t = NormalizeDigits(VelratoTreeResolver.CleanNameTerm(text))
+        Dim t = NormalizeDigits(SilaTreeResolver.CleanNameTerm(text))
         t = Regex.Replace(t, "(حساب|الحساب|رقم|باسم)", " ", RegexOptions.IgnoreCase)
         t = Regex.Replace(t, "(من|إلى|الى|في|على)$", " ", RegexOptions.IgnoreCase)
         Return NormalizeSpaces(t)

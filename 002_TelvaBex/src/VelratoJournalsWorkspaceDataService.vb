@@ -307,9 +307,9 @@ Public NotInheritable Class VelratoJournalsWorkspaceDataService
         ' belong to only one command's collection. The section order fixes the indexes 0 to 2 that
         ' are read below.
         Dim sections = Await Task.WhenAll(
-            VelratoWorkspaceSectionDataLoader.LoadAsync("Journals.Metrics", metricsSql, QueryParameters(context), "تعذر تحميل مؤشرات القيود المالية.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync("Journals.Trend", trendSql, QueryParameters(context), "تعذر تحميل الرسم البياني للقيود المالية.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync("Journals.TopAccounts", primaryAnalysisSql, QueryParameters(context), "تعذر تحميل تحليل الحسابات الأكثر حركة.", cancellationToken))
+            SilaWorkspaceSectionDataLoader.LoadAsync("Journals.Metrics", metricsSql, QueryParameters(context), "تعذر تحميل مؤشرات القيود المالية.", cancellationToken),
+            SilaWorkspaceSectionDataLoader.LoadAsync("Journals.Trend", trendSql, QueryParameters(context), "تعذر تحميل الرسم البياني للقيود المالية.", cancellationToken),
+            SilaWorkspaceSectionDataLoader.LoadAsync("Journals.TopAccounts", primaryAnalysisSql, QueryParameters(context), "تعذر تحميل تحليل الحسابات الأكثر حركة.", cancellationToken))
 
         Dim metricsTable As DataTable = sections(0).Rows
         Dim trendTable As DataTable = sections(1).Rows

@@ -30,7 +30,7 @@ Public NotInheritable Class VelratoMainShellModeResolver
 
     Public Shared Function AutomaticWorkspace() As Boolean
         Try
-            Dim licenseKind = VelratoHeadlessCompanyHost.CurrentLicenseKind()
+            Dim licenseKind = SilaHeadlessCompanyHost.CurrentLicenseKind()
             Dim perpetualHasServices = String.Equals(licenseKind, "Perpetual", StringComparison.OrdinalIgnoreCase) AndAlso
                                        VelratoPrivateFeatures.PerpetualServicesForShell()
             ' Counts as activated when licFlag is set or an activation key is present.

@@ -30,7 +30,7 @@ Partial Public NotInheritable Class VelratoManufacturingBatchService
         If requestedStore > 0 AndAlso defaultOrSavedStore = requestedStore Then Return True
         ' A current user number of 0 skips the permission check.
         If VelratoWorkspaceAuthorizationService.CurrentUserNumber() = 0 Then Return True
-        Dim dr = VelratoExecutionUserContext.Current.UserDr
+        Dim dr = SilaExecutionUserContext.Current.UserDr
         ' If the ChangeStore column is missing or null, access is denied rather than defaulted.
         If dr Is Nothing OrElse dr.Table Is Nothing OrElse Not dr.Table.Columns.Contains("ChangeStore") OrElse dr.IsNull("ChangeStore") Then Return False
         Return VelratoPermissionEvaluator.CanExecuteLegacyField("ChangeStore", False)

@@ -38,7 +38,7 @@ Public NotInheritable Class VelratoManufacturingDemandService
         EnsureCreatePermission()
         Using con As New SqlConnection(connectionString)
             con.Open()
-            Return Query(con, Nothing, "SELECT s.StoreID,s.StoreName FROM dbo.TblStore s WHERE 1=1" & StoreDeletionFilter(con, Nothing) & VelratoInventoryReportQueryPolicy.LockedStoreFilter("s.StoreID") & " ORDER BY s.StoreName")
+            Return Query(con, Nothing, "SELECT s.StoreID,s.StoreName FROM dbo.TblStore s WHERE 1=1" & StoreDeletionFilter(con, Nothing) & SilaInventoryReportQueryPolicy.LockedStoreFilter("s.StoreID") & " ORDER BY s.StoreName")
         End Using
     End Function
 
@@ -70,7 +70,7 @@ Public NotInheritable Class VelratoManufacturingDemandService
             ' these locks.
             Using tx = con.BeginTransaction(IsolationLevel.Serializable)
                 Try
-                    VelratoInventoryAtomicOperations.AcquireInvoicePostingLock(con, tx)
+                    SilaInventoryAtomicOperations.AcquireInvoicePostingLock(con, tx)
                     ' The preview is rebuilt inside the serializable transaction with the caller's
                     ' own return maps. Inside a transaction ReadMovements adds UPDLOCK,HOLDLOCK,
                     ' so the source rows it reads stay locked until commit or rollback.
@@ -493,11 +493,11 @@ Public NotInheritable Class VelratoManufacturingDemandService
         ' Lock hints are added only inside a transaction. The preview outside a transaction reads
         ' without holding locks.
         Dim lockHint = If(tx Is Nothing, "", " WITH(UPDLOCK,HOLDLOCK)")
-        Return Query(con, tx, "SELECT h.IDNumber,h.DocumentType,h.FatoraID,h.ItemID,ISNULL(h.ItemName,i.ItemName) ItemName,h.StoreID,st.StoreName,h.UnitID,u.UnitName,ISNULL(h.UnitKmia,1) UnitKmia,ISNULL(h.KmiaPay,0) KmiaPay,ISNULL(h.KmiaShra,0) KmiaShra,f.DocumentDate,s.DocumentType FormType,s.SheetName,ISNULL(f.FatoraPayShraID,0) FatoraPayShraID,ISNULL(f.FatoraDocumentType,0) FatoraDocumentType FROM dbo.TblFatoraHaraka h" & lockHint & " JOIN dbo.TblFatora f" & lockHint & " ON f.FatoraID=h.FatoraID AND f.DocumentType=h.DocumentType JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType JOIN dbo.TblItem i ON i.ItemID=h.ItemID JOIN dbo.TblUnity u ON u.UnitID=h.UnitID JOIN dbo.TblStore st ON st.StoreID=h.StoreID WHERE ISNULL(f.Del,0)=0 AND ISNULL(f.DocumentWait,1)=0 AND ISNULL(s.StopFatoraHaraka,0)<>1 AND ISNULL(i.Del,0)=0 AND ISNULL(i.ItemType,0)<>1" & If(excludeHiddenRows, " AND ISNULL(h.HideRow,0)<>1", "") & VelratoInventoryReportQueryPolicy.MovementAccessFilter("f", "h") & filter & " ORDER BY f.DocumentDate,h.IDNumber", parameters)
+        Return Query(con, tx, "SELECT h.IDNumber,h.DocumentType,h.FatoraID,h.ItemID,ISNULL(h.ItemName,i.ItemName) ItemName,h.StoreID,st.StoreName,h.UnitID,u.UnitName,ISNULL(h.UnitKmia,1) UnitKmia,ISNULL(h.KmiaPay,0) KmiaPay,ISNULL(h.KmiaShra,0) KmiaShra,f.DocumentDate,s.DocumentType FormType,s.SheetName,ISNULL(f.FatoraPayShraID,0) FatoraPayShraID,ISNULL(f.FatoraDocumentType,0) FatoraDocumentType FROM dbo.TblFatoraHaraka h" & lockHint & " JOIN dbo.TblFatora f" & lockHint & " ON f.FatoraID=h.FatoraID AND f.DocumentType=h.DocumentType JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType JOIN dbo.TblItem i ON i.ItemID=h.ItemID JOIN dbo.TblUnity u ON u.UnitID=h.UnitID JOIN dbo.TblStore st ON st.StoreID=h.StoreID WHERE ISNULL(f.Del,0)=0 AND ISNULL(f.DocumentWait,1)=0 AND ISNULL(s.StopFatoraHaraka,0)<>1 AND ISNULL(i.Del,0)=0 AND ISNULL(i.ItemType,0)<>1" & If(excludeHiddenRows, " AND ISNULL(h.HideRow,0)<>1", "") & SilaInventoryReportQueryPolicy.MovementAccessFilter("f", "h") & filter & " ORDER BY f.DocumentDate,h.IDNumber", parameters)
     End Function
     ''' <summary>يحذف من الاختيار وجداوله المؤقتة المحددات غير المسموح بقراءتها قبل الاستخدام.</summary>
     Private Shared Sub KeepOnlyReadableSaleSelection(ByVal con As SqlConnection, ByVal tx As SqlTransaction)
-        Dim readable = " FROM dbo.TblFatoraHaraka h JOIN dbo.TblFatora f ON f.FatoraID=h.FatoraID AND f.DocumentType=h.DocumentType JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType JOIN dbo.TblItem i ON i.ItemID=h.ItemID JOIN dbo.TblUnity u ON u.UnitID=h.UnitID JOIN dbo.TblStore st ON st.StoreID=h.StoreID WHERE ISNULL(f.Del,0)=0 AND ISNULL(f.DocumentWait,1)=0 AND ISNULL(s.StopFatoraHaraka,0)<>1 AND ISNULL(h.HideRow,0)<>1 AND ISNULL(i.Del,0)=0 AND ISNULL(i.ItemType,0)<>1 AND s.DocumentType=1" & VelratoInventoryReportQueryPolicy.MovementAccessFilter("f", "h")
+        Dim readable = " FROM dbo.TblFatoraHaraka h JOIN dbo.TblFatora f ON f.FatoraID=h.FatoraID AND f.DocumentType=h.DocumentType JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType JOIN dbo.TblItem i ON i.ItemID=h.ItemID JOIN dbo.TblUnity u ON u.UnitID=h.UnitID JOIN dbo.TblStore st ON st.StoreID=h.StoreID WHERE ISNULL(f.Del,0)=0 AND ISNULL(f.DocumentWait,1)=0 AND ISNULL(s.StopFatoraHaraka,0)<>1 AND ISNULL(h.HideRow,0)<>1 AND ISNULL(i.Del,0)=0 AND ISNULL(i.ItemType,0)<>1 AND s.DocumentType=1" & SilaInventoryReportQueryPolicy.MovementAccessFilter("f", "h")
         Execute(con, tx, "DELETE movement FROM #DemandMovements movement WHERE NOT EXISTS(SELECT 1" & readable & " AND h.IDNumber=movement.ID); DELETE invoice FROM #DemandInvoices invoice WHERE NOT EXISTS(SELECT 1" & readable & " AND h.DocumentType=invoice.DocumentType AND h.FatoraID=invoice.FatoraID);")
     End Sub
     Private Shared Sub CreateSelectionTables(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal selection As VelratoManufacturingDemandSelection)
@@ -522,7 +522,7 @@ Public NotInheritable Class VelratoManufacturingDemandService
         Return t.Rows(0)
     End Function
     Private Shared Sub ValidateStore(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal storeID As Long)
-        If storeID <= 0 OrElse Convert.ToInt32(Scalar(con, tx, "SELECT COUNT(*) FROM dbo.TblStore s WHERE s.StoreID=@store" & StoreDeletionFilter(con, tx) & VelratoInventoryReportQueryPolicy.LockedStoreFilter("s.StoreID"), "@store", storeID), CultureInfo.InvariantCulture) <> 1 Then Throw New UnauthorizedAccessException("مخزن المنتج غير صالح أو غير مسموح.")
+        If storeID <= 0 OrElse Convert.ToInt32(Scalar(con, tx, "SELECT COUNT(*) FROM dbo.TblStore s WHERE s.StoreID=@store" & StoreDeletionFilter(con, tx) & SilaInventoryReportQueryPolicy.LockedStoreFilter("s.StoreID"), "@store", storeID), CultureInfo.InvariantCulture) <> 1 Then Throw New UnauthorizedAccessException("مخزن المنتج غير صالح أو غير مسموح.")
     End Sub
     Private Shared Function StoreDeletionFilter(ByVal con As SqlConnection, ByVal tx As SqlTransaction) As String
         ' COL_LENGTH is NULL when TblStore has no Del column. The deletion filter is then left

@@ -86,7 +86,7 @@ Public NotInheritable Class VelratoManufacturingProductUiRow
         Get
             Dim grid As Decimal
             Dim errorMessage As String = Nothing
-            Return Not VelratoDecimalExpression.TryCalculate(QuantityText, grid, errorMessage) OrElse
+            Return Not SilaDecimalExpression.TryCalculate(QuantityText, grid, errorMessage) OrElse
                    Decimal.Round(grid, 3, MidpointRounding.AwayFromZero) <>
                    Decimal.Round(Output.Quantity, 3, MidpointRounding.AwayFromZero)
         End Get

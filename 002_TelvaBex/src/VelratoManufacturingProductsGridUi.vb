@@ -159,7 +159,7 @@ Public NotInheritable Class VelratoManufacturingProductsGridUi
         AddHandler _grid.MouseUp,
             Sub(sender, e)
                 If e.Button = MouseButtons.Left Then
-                    VelratoManufacturingInputSelection.CompleteFirstClick(TryCast(_view.ActiveEditor, TextEdit))
+                    SilaManufacturingInputSelection.CompleteFirstClick(TryCast(_view.ActiveEditor, TextEdit))
                 End If
             End Sub
         AddHandler _view.KeyDown, AddressOf ProductKeyDown
@@ -266,7 +266,7 @@ Public NotInheritable Class VelratoManufacturingProductsGridUi
                 Dim errorMessage As String = Nothing
 
                 If row IsNot Nothing AndAlso
-                   (Not VelratoDecimalExpression.TryCalculate(_editor.Text, value, errorMessage) OrElse
+                   (Not SilaDecimalExpression.TryCalculate(_editor.Text, value, errorMessage) OrElse
                     (Decimal.Round(value, 3, MidpointRounding.AwayFromZero) <>
                      Decimal.Round(row.Output.Quantity, 3, MidpointRounding.AwayFromZero))) Then
                     Return True
@@ -582,7 +582,7 @@ Public NotInheritable Class VelratoManufacturingProductsGridUi
             Return
         End If
 
-        VelratoManufacturingInputSelection.SelectInitialText(editor)
+        SilaManufacturingInputSelection.SelectInitialText(editor)
     End Sub
 
     ''' <summary>
@@ -934,7 +934,7 @@ Public NotInheritable Class VelratoManufacturingProductsGridUi
             ' ProductKeyDown. The hook is removed when the editor hides.
             AddHandler _editor.KeyDown, AddressOf ProductKeyDown
             _editor.Focus()
-            VelratoManufacturingInputSelection.SelectInitialText(TryCast(_editor, TextEdit))
+            SilaManufacturingInputSelection.SelectInitialText(TryCast(_editor, TextEdit))
         End If
     End Sub
 

@@ -249,7 +249,7 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         End If
         ' The posting lock is taken before the accepted-link check so that the check and the
         ' preview both run under it.
-        VelratoInventoryAtomicOperations.AcquireInvoicePostingLock(con, tx)
+        SilaInventoryAtomicOperations.AcquireInvoicePostingLock(con, tx)
         ' HOLDLOCK keeps the range read here locked until the caller's transaction ends, so an
         ' accepted link cannot appear between this check and the preview below. The OBJECT_ID test
         ' makes a missing link table count as "no accepted correction" instead of failing the

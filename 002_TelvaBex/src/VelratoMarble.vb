@@ -69,7 +69,7 @@ Public NotInheritable Class VelratoMarbleSketchRenderer
             ' noteArea is in scaled units, so after ScaleTransform it covers the body exactly: a
             ' 400 px body at scale 2 gives a 200-unit area.
             Dim noteArea = New RectangleF(0.0F, 0.0F, body.Width / scale, body.Height / scale)
-            Dim mode = If(palette.NoteNumbered, VelratoMarbleSketchLabelMode.Numbered, VelratoMarbleSketchMarkupPainter.AutoLabelMode(noteArea.Width))
+            Dim mode = If(palette.NoteNumbered, SilaMarbleSketchLabelMode.Numbered, VelratoMarbleSketchMarkupPainter.AutoLabelMode(noteArea.Width))
             Dim labelFont As Font = Nothing
             Try
                 labelFont = New Font(If(palette.LabelFont Is Nothing, "Segoe UI", palette.LabelFont.FontFamily.Name), 9.0F, FontStyle.Regular, GraphicsUnit.Point)

@@ -138,7 +138,7 @@ Public NotInheritable Class VelratoMarbleServiceDefinition
         Get
             ' This is recomputed on every read, so edits to Category or ServiceName show at
             ' once.
-            Return VelratoMarbleCategories.Effective(Category, ServiceName)
+            Return SilaMarbleCategories.Effective(Category, ServiceName)
         End Get
     End Property
 End Class

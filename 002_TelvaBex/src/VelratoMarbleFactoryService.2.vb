@@ -17,7 +17,7 @@ Partial Public NotInheritable Class VelratoMarbleFactoryService
         ValidateMarbleCurrencyRate(expectedOldRate) : ValidateMarbleCurrencyRate(newRate)
         ' Taken before the invoice is read, so the state checks below and the updates run under
         ' the same lock.
-        VelratoInventoryAtomicOperations.AcquireInvoicePostingLock(con, tx)
+        SilaInventoryAtomicOperations.AcquireInvoicePostingLock(con, tx)
         Dim invoiceRow = ReadInvoice(con, tx, invoice, sheet, True) : RequireDocumentPermission(invoiceRow, "Edit")
         If N(invoiceRow, "DocumentWait") <> 1D Then Throw New InvalidOperationException("ألغ اعتماد الفاتورة أولًا قبل تغيير عملتها.")
         If N(invoiceRow, "HasMarbleDetails") <> 1D Then Throw New InvalidOperationException("الفاتورة لا تحتوي تفاصيل رخام محفوظة.")
@@ -327,10 +327,10 @@ Partial Public NotInheritable Class VelratoMarbleFactoryService
     Private Sub LoadCutWageInto(con As SqlConnection, group As VelratoMarbleGroupDraft, operations As DataTable)
         Dim hasCut = False
         For i = 0 To group.Operations.Count - 1
-            Dim category = VelratoMarbleCategories.Effective(If(operations.Columns.Contains("Category") AndAlso Not operations.Rows(i).IsNull("Category"),
+            Dim category = SilaMarbleCategories.Effective(If(operations.Columns.Contains("Category") AndAlso Not operations.Rows(i).IsNull("Category"),
                                       T(operations.Rows(i), "Category"), ""), group.Operations(i).ServiceName)
             group.Operations(i).Category = category
-            If VelratoMarbleCategories.IsCut(category) Then hasCut = True
+            If SilaMarbleCategories.IsCut(category) Then hasCut = True
         Next
         ' Ordering by Del returns an active record before a deleted one.
         Dim rows = Query(con, Nothing, "SELECT TOP(1) * FROM dbo.TblMarbleCutWage WHERE GroupID=@group ORDER BY Del",
@@ -361,7 +361,7 @@ Partial Public NotInheritable Class VelratoMarbleFactoryService
                                                      operation As VelratoMarbleOperationDraft) As String
         Dim value = Scalar(con, tx, "SELECT Category FROM dbo.TblMarbleService WHERE ServiceItemID=@item",
                            "@item", operation.ServiceItemID)
-        Return VelratoMarbleCategories.Effective(If(value Is Nothing OrElse value Is DBNull.Value, "", Convert.ToString(value, CultureInfo.InvariantCulture)),
+        Return SilaMarbleCategories.Effective(If(value Is Nothing OrElse value Is DBNull.Value, "", Convert.ToString(value, CultureInfo.InvariantCulture)),
                                               operation.ServiceName)
     End Function
 

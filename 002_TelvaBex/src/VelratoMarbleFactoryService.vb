@@ -23,7 +23,7 @@ Partial Public NotInheritable Class VelratoMarbleFactoryService
         ' Zero rows (unknown item) or several (multiple service rows) fall back to the operation's
         ' own category.
         If rows.Rows.Count <> 1 Then Return ResolveOperationCategory(con, tx, operation)
-        Return VelratoMarbleCategories.Effective(If(rows.Rows(0).IsNull("Category"), "", T(rows.Rows(0), "Category")), T(rows.Rows(0), "ItemName"))
+        Return SilaMarbleCategories.Effective(If(rows.Rows(0).IsNull("Category"), "", T(rows.Rows(0), "Category")), T(rows.Rows(0), "ItemName"))
     End Function
 
     Private Shared Function ReadDisplayLineOrder(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal invoice As Long, ByVal sheet As Long) As List(Of Long)

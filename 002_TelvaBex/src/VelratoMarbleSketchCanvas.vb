@@ -1047,7 +1047,7 @@ Public Class VelratoMarbleSketchCanvas
         End Using
 
         ' الملاحظات بنفس رسّام الطباعة (الوضع التلقائي ما لم يُفرَض الترقيم).
-        Dim labels As VelratoMarbleSketchLabelMode = If(_forceNumbered, VelratoMarbleSketchLabelMode.Numbered, VelratoMarbleSketchMarkupPainter.AutoLabelMode(body.Width))
+        Dim labels As SilaMarbleSketchLabelMode = If(_forceNumbered, SilaMarbleSketchLabelMode.Numbered, VelratoMarbleSketchMarkupPainter.AutoLabelMode(body.Width))
         Dim ink As Color = InkColor
         VelratoMarbleSketchMarkupPainter.Draw(g, body, _length, _width, _markup, ink, bg, Font, labels, _selected, 1.6F, False)
         DrawHandlesAndPreview(g, body, bg, ink)

@@ -54,7 +54,7 @@ Public NotInheritable Class VelratoMarbleSummaryBuilder
 
         ' The order of these rows fixes the listing order of items and services, and which line of
         ' a group is seen first.
-        For Each line As DataRow In VelratoMarbleReportProjection.OrderedRows(source, mode)
+        For Each line As DataRow In SilaMarbleReportProjection.OrderedRows(source, mode)
             Dim groupId As String = Text(line, "GroupID")
             Dim isService As Boolean = Flag(line, "IsService")
             Dim isImplicit As Boolean = Flag(line, "IsImplicit")
@@ -167,7 +167,7 @@ Public NotInheritable Class VelratoMarbleSummaryBuilder
             ' Prints up to three decimals in the current culture, for example 2.5 followed by the
             ' short unit.
             row("QuantityText") = serviceQuantity(key).ToString("0.###", CultureInfo.CurrentCulture) _
-                & If(service(1).Length > 0, " " & VelratoMarbleReportProjection.ShortUnit(service(1)), String.Empty)
+                & If(service(1).Length > 0, " " & SilaMarbleReportProjection.ShortUnit(service(1)), String.Empty)
             If result.ShowServiceAmount AndAlso serviceAmountKeys.Contains(key) Then
                 row("Amount") = serviceAmount(key)
                 totalServiceAmount += serviceAmount(key)
@@ -257,7 +257,7 @@ Public NotInheritable Class VelratoMarbleSummaryBuilder
             ' Values are positional and must follow the Services column order.
             result.Services.Rows.Add(New Object() {service(0), service(1), serviceQuantity(key),
                 serviceQuantity(key).ToString("0.###", CultureInfo.CurrentCulture) _
-                    & If(service(1).Length > 0, " " & VelratoMarbleReportProjection.ShortUnit(service(1)), String.Empty),
+                    & If(service(1).Length > 0, " " & SilaMarbleReportProjection.ShortUnit(service(1)), String.Empty),
                 serviceAmount(key), False})
             totalServices += serviceAmount(key)
         Next

@@ -77,7 +77,7 @@ Public NotInheritable Class VelratoMarbleWagesSheet
 
         Dim lastGroup As String = String.Empty
 
-        For Each sourceRow As DataRow In VelratoMarbleReportProjection.OrderedRows(source, SilaMarblePrintMode.OperationTicket)
+        For Each sourceRow As DataRow In SilaMarbleReportProjection.OrderedRows(source, SilaMarblePrintMode.OperationTicket)
             ' Only service lines become wage rows. A null IsService counts as not a service.
             If Not ReadBoolean(sourceRow, "IsService") Then Continue For
 
@@ -98,7 +98,7 @@ Public NotInheritable Class VelratoMarbleWagesSheet
                 Dim itemName As String = If(ReadText(sourceRow, "MaterialName").Length > 0, ReadText(sourceRow, "MaterialName"), ReadText(sourceRow, "Description"))
                 heading("ItemName") = itemName
                 heading("Description") = itemName
-                heading("Piece") = VelratoMarbleReportProjection.CompactDimensions(sourceRow)
+                heading("Piece") = SilaMarbleReportProjection.CompactDimensions(sourceRow)
                 heading("IsHeader") = True
                 heading("GroupKey") = groupKey
                 ' Headers get 0 rather than null. Technicians then skips them, and its Int64
@@ -123,7 +123,7 @@ Public NotInheritable Class VelratoMarbleWagesSheet
             ' Grouped rows leave Piece empty because the header already shows it.
             If groupKey.Length = 0 Then
                 Dim pieceMaterial As String = ReadText(sourceRow, "MaterialName")
-                Dim pieceDimensions As String = VelratoMarbleReportProjection.CompactDimensions(sourceRow)
+                Dim pieceDimensions As String = SilaMarbleReportProjection.CompactDimensions(sourceRow)
                 ' The line break is used only when both material and dimensions exist.
                 ' Otherwise whichever is present is shown alone.
                 wagesRow("Piece") = If(pieceMaterial.Length > 0 AndAlso pieceDimensions.Length > 0, pieceMaterial & Environment.NewLine & pieceDimensions, pieceMaterial & pieceDimensions)
@@ -133,7 +133,7 @@ Public NotInheritable Class VelratoMarbleWagesSheet
             wagesRow("Quantity") = ReadDecimal(sourceRow, "WorkerQuantity")
             ' The display text rounds to three decimals in the current culture. Quantity keeps
             ' the full value for totals.
-            wagesRow("QuantityUnit") = ReadDecimal(sourceRow, "WorkerQuantity").ToString("0.###", CultureInfo.CurrentCulture) & " " & VelratoMarbleReportProjection.ShortUnit(ReadText(sourceRow, "WorkerUnitName"))
+            wagesRow("QuantityUnit") = ReadDecimal(sourceRow, "WorkerQuantity").ToString("0.###", CultureInfo.CurrentCulture) & " " & SilaMarbleReportProjection.ShortUnit(ReadText(sourceRow, "WorkerUnitName"))
             Dim rowCategory As String = ReadText(sourceRow, "Category")
             ' An empty category falls back to the fixed wages caption so totals still group
             ' it.
@@ -249,12 +249,12 @@ Public NotInheritable Class VelratoMarbleWagesSheet
             quantities(category)(unit) += ReadDecimal(row, "Quantity")
         Next
 
-        Dim order As String() = VelratoMarbleCategories.Defaults
+        Dim order As String() = SilaMarbleCategories.Defaults
         ' Names are matched after Normalize on both sides. A category missing from Defaults
         ' ranks after all known ones, and ties keep first-seen order.
         Dim rankOf = Function(name As String) As Integer
                          For index As Integer = 0 To order.Length - 1
-                             If String.Equals(VelratoMarbleCategories.Normalize(order(index)), VelratoMarbleCategories.Normalize(name), StringComparison.Ordinal) Then
+                             If String.Equals(SilaMarbleCategories.Normalize(order(index)), SilaMarbleCategories.Normalize(name), StringComparison.Ordinal) Then
                                  Return index
                              End If
                          Next
@@ -271,7 +271,7 @@ Public NotInheritable Class VelratoMarbleWagesSheet
             ' Different units are joined with " + " and never converted.
             For Each unit As String In units(entry.Name)
                 Dim unitTotal As Decimal = quantities(entry.Name)(unit)
-                If unitTotal <> 0D Then quantityParts.Add(unitTotal.ToString("0.###", CultureInfo.CurrentCulture) & " " & VelratoMarbleReportProjection.ShortUnit(unit))
+                If unitTotal <> 0D Then quantityParts.Add(unitTotal.ToString("0.###", CultureInfo.CurrentCulture) & " " & SilaMarbleReportProjection.ShortUnit(unit))
             Next
             result.Rows.Add(entry.Name, String.Join(" + ", quantityParts), amounts(entry.Name))
         Next

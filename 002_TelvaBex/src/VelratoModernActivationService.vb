@@ -51,7 +51,7 @@ Public NotInheritable Class VelratoModernActivationService
     Public Function SuspendForDevice(appCode As String, activationCode As String, deviceFingerprint As String) As Boolean
         Using connection As New SqlConnection(_connectionString)
             connection.Open()
-            Dim candidates = VelratoDeviceIdentity.ForServer(connection, deviceFingerprint, _commandTimeoutSeconds).LookupCandidates()
+            Dim candidates = SilaDeviceIdentity.ForServer(connection, deviceFingerprint, _commandTimeoutSeconds).LookupCandidates()
             ' Candidates are tried in order. SQL error 51102 moves on to the next one, but on the
             ' last candidate it propagates to the caller.
             For index = 0 To candidates.Count - 1
@@ -96,7 +96,7 @@ Public NotInheritable Class VelratoModernActivationService
         Try
             Using connection As New SqlConnection(_connectionString)
                 connection.Open()
-                Dim candidates = VelratoDeviceIdentity.ForServer(connection, deviceFingerprint.Trim(), _commandTimeoutSeconds).LookupCandidates()
+                Dim candidates = SilaDeviceIdentity.ForServer(connection, deviceFingerprint.Trim(), _commandTimeoutSeconds).LookupCandidates()
                 For index = 0 To candidates.Count - 1
                     Try
                         Using command As New SqlCommand("lic.usp_RegisterActivationIdentity", connection)
@@ -152,7 +152,7 @@ Public NotInheritable Class VelratoModernActivationService
                 End If
                 ' The connection is opened before ForServer because the identity lookup uses it.
                 connection.Open()
-                Dim wire = VelratoDeviceIdentity.ForServer(connection, deviceFingerprint, _commandTimeoutSeconds)
+                Dim wire = SilaDeviceIdentity.ForServer(connection, deviceFingerprint, _commandTimeoutSeconds)
                 command.Parameters.Add("@DeviceFingerprint", SqlDbType.NVarChar, 200).Value = wire.Fingerprint
                 ' When the identity is disabled, only the fingerprint is sent, with none of the
                 ' extended identity parameters.
@@ -176,7 +176,7 @@ Public NotInheritable Class VelratoModernActivationService
                     state = VelratoClientLicenseState.FromServerRow(table.Rows(0))
                     ' The identity is recorded only after the server reports success, so a refused
                     ' fingerprint is not kept.
-                    If state IsNot Nothing AndAlso state.IsSuccessful Then VelratoDeviceIdentity.RecordAccepted(wire)
+                    If state IsNot Nothing AndAlso state.IsSuccessful Then SilaDeviceIdentity.RecordAccepted(wire)
                 End Using
             End Using
             ' True means the server answered, not that the licence is valid. The caller must

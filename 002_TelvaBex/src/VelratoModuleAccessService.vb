@@ -379,7 +379,7 @@ Public Module VelratoModuleAccessService
            (Not VelratoStoreAvailability.IsAvailable OrElse Not VelratoPrivateFeatures.IsEligible()) Then Return False
         If (String.Equals(permissionName, "BarWebSyncCenter", StringComparison.OrdinalIgnoreCase) OrElse
             String.Equals(permissionName, "AllowWebSyncManage", StringComparison.OrdinalIgnoreCase)) AndAlso
-           (Not VelratoWebAvailability.IsAvailable OrElse Not VelratoPrivateFeatures.IsEligible()) Then Return False
+           (Not SilaWebAvailability.IsAvailable OrElse Not VelratoPrivateFeatures.IsEligible()) Then Return False
 
         ' SystemType 4 and 5 hide the listed ribbon pages by exact name. The name was trimmed
         ' above, so surrounding spaces do not defeat the match.

@@ -32,13 +32,13 @@ Friend NotInheritable Class VelratoNativeInventoryCostReconciliation
         End If
 
         Dim result As DataTable
-        Using VelratoReportStudioService.EnterActor(context)
-            VelratoReportStudioService.Demand(context)
+        Using SilaReportStudioService.EnterActor(context)
+            SilaReportStudioService.Demand(context)
             If Not context.ReportAllowed("BarMakhzonHaraka") OrElse
                Not VelratoModuleAccessService.ScopeAvailable("Inventory") Then
                 Throw New UnauthorizedAccessException("تقرير حركة المخزون غير متاح لهذا المستخدم.")
             End If
-            If Not VelratoInventoryReportQueryPolicy.CanViewCosts() Then
+            If Not SilaInventoryReportQueryPolicy.CanViewCosts() Then
                 Throw New UnauthorizedAccessException("عرض تكلفة المخزون غير متاح لهذا المستخدم.")
             End If
 
@@ -63,26 +63,26 @@ Friend NotInheritable Class VelratoNativeInventoryCostReconciliation
             ElseIf context.Actor <> 0 Then
                 Throw New UnauthorizedAccessException("تعذر تحديد نطاق المستخدم.")
             End If
-            If cost > 0 AndAlso Not VelratoReportDimensions.CostCentersVisible() Then
+            If cost > 0 AndAlso Not SilaReportDimensions.CostCentersVisible() Then
                 Throw New UnauthorizedAccessException("مراكز التكلفة غير متاحة.")
             End If
-            If project > 0 AndAlso Not VelratoReportDimensions.ProjectsVisible() Then
+            If project > 0 AndAlso Not SilaReportDimensions.ProjectsVisible() Then
                 Throw New UnauthorizedAccessException("المشاريع غير متاحة.")
             End If
 
             ' Zero ids are passed as Nothing so no dimension is demanded.
-            VelratoReportStudioDimensionValidation.Demand(context, If(cost > 0, cost, CType(Nothing, Long?)), If(project > 0, project, CType(Nothing, Long?)))
+            SilaReportStudioDimensionValidation.Demand(context, If(cost > 0, cost, CType(Nothing, Long?)), If(project > 0, project, CType(Nothing, Long?)))
 
             ' Branch 0 means all branches only for users who may see all branches. Anyone else is
             ' held to the work branch.
             If branch = 0 AndAlso Not context.SeeAllBranches Then branch = context.WorkBranch
-            Dim scope = VelratoFinancialStatementsScopedRead.CaptureScope(context.Source, branch)
+            Dim scope = SilaFinancialStatementsScopedRead.CaptureScope(context.Source, branch)
             If scope.Denied Then Throw New UnauthorizedAccessException(scope.UnavailableReason)
             If scope.UnavailableReason <> "" Then Throw New InvalidOperationException(scope.UnavailableReason)
             Dim scopeParams As List(Of SqlParameter) = Nothing
             Dim filter = scope.BuildFilter("f.BranchID", "@inventoryBranch", scopeParams)
-            Dim activityAccess = VelratoInventoryReportQueryPolicy.MovementAccessFilterCaptured("f", "h", context.Subject, context.UserRow)
-            activityAccess &= VelratoItemMasterQueryHelper.StandardItemIdFilter(context.Source, "h.ItemID")
+            Dim activityAccess = SilaInventoryReportQueryPolicy.MovementAccessFilterCaptured("f", "h", context.Subject, context.UserRow)
+            activityAccess &= SilaItemMasterQueryHelper.StandardItemIdFilter(context.Source, "h.ItemID")
             Dim parameters As New List(Of SqlParameter) From {
                 New SqlParameter("@item", SqlDbType.BigInt) With {.Value = item},
                 New SqlParameter("@store", SqlDbType.BigInt) With {.Value = store},
@@ -93,14 +93,14 @@ Friend NotInheritable Class VelratoNativeInventoryCostReconciliation
             }
             parameters.AddRange(scopeParams)
 
-            Using reads = VelratoCapturedFinancialRead.Begin(context)
+            Using reads = SilaCapturedFinancialRead.Begin(context)
                 cancellation.ThrowIfCancellationRequested()
-                Dim privacyLevel = VelratoNativeJournalAnalysis.DemandPrivacySession(context)
+                Dim privacyLevel = SilaNativeJournalAnalysis.DemandPrivacySession(context)
                 Dim privacyFilter = ""
                 If privacyLevel >= 0 Then
                     ' The privacy filter is applied only when both document tables have an enabled
                     ' filter predicate. The count must be exactly 2.
-                    If Convert.ToInt32(VelratoCapturedFinancialRead.Scalar(context.Source,
+                    If Convert.ToInt32(SilaCapturedFinancialRead.Scalar(context.Source,
                         "SELECT COUNT(DISTINCT p.target_object_id) " &
                         "FROM sys.security_predicates p JOIN sys.security_policies s ON s.object_id=p.object_id " &
                         "WHERE s.is_enabled=1 AND p.predicate_type=0 " &
@@ -113,25 +113,25 @@ Friend NotInheritable Class VelratoNativeInventoryCostReconciliation
                     parameters.Add(New SqlParameter("@privacyLevel", SqlDbType.Int) With {.Value = privacyLevel})
                 End If
                 ' The item must exist exactly once and not be deleted.
-                If item > 0 AndAlso Convert.ToInt64(VelratoCapturedFinancialRead.Scalar(context.Source,
+                If item > 0 AndAlso Convert.ToInt64(SilaCapturedFinancialRead.Scalar(context.Source,
                     "SELECT COUNT_BIG(*) FROM dbo.TblItem WHERE ItemID=@item AND ISNULL(Del,0)<>1",
                     parameters.ToArray, False), CultureInfo.InvariantCulture) <> 1 Then Throw New InvalidOperationException("الصنف غير موجود.")
-                If store > 0 AndAlso Convert.ToInt64(VelratoCapturedFinancialRead.Scalar(context.Source,
+                If store > 0 AndAlso Convert.ToInt64(SilaCapturedFinancialRead.Scalar(context.Source,
                     "SELECT COUNT_BIG(*) FROM dbo.TblStore WHERE StoreID=@store",
                     parameters.ToArray, False), CultureInfo.InvariantCulture) <> 1 Then Throw New InvalidOperationException("المخزن غير موجود.")
                 ' The base currency is the first setting row of group 0 by IDNumber. It must be
                 ' positive.
-                Dim baseCurrency = Convert.ToInt64(VelratoCapturedFinancialRead.Scalar(context.Source,
+                Dim baseCurrency = Convert.ToInt64(SilaCapturedFinancialRead.Scalar(context.Source,
                     "SELECT TOP(1) CurrID FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber",
                     New SqlParameter() {}, False), CultureInfo.InvariantCulture)
                 If baseCurrency <= 0 Then Throw New InvalidOperationException("عملة الشركة الأساسية غير محددة.")
 
                 ' Legs can only be mapped to stores when both the table and its StoreID column
                 ' exist.
-                Dim hasLegStore = Convert.ToInt32(VelratoCapturedFinancialRead.Scalar(context.Source,
+                Dim hasLegStore = Convert.ToInt32(SilaCapturedFinancialRead.Scalar(context.Source,
                     "SELECT CASE WHEN OBJECT_ID(N'dbo.TblInvoiceJournalCostLeg',N'U') IS NOT NULL AND COL_LENGTH(N'dbo.TblInvoiceJournalCostLeg',N'StoreID') IS NOT NULL THEN 1 ELSE 0 END",
                     New SqlParameter() {}, False), CultureInfo.InvariantCulture) = 1
-                Dim movementSource = VelratoCapturedFinancialRead.InventoryMovementSource(context)
+                Dim movementSource = SilaCapturedFinancialRead.InventoryMovementSource(context)
                 Dim sourceFrom = " FROM " & movementSource & " h JOIN dbo.TblFatora f ON f.FatoraID=h.FatoraID" &
                     " AND f.DocumentType=h.DocumentType JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType" &
                     " LEFT JOIN dbo.TblStore st ON st.StoreID=h.StoreID"
@@ -154,7 +154,7 @@ Friend NotInheritable Class VelratoNativeInventoryCostReconciliation
                     " GROUP BY h.FatoraID,h.DocumentType,ISNULL(h.StoreID,0),s.DocumentType,ISNULL(s.SheetName,N'')," &
                     "f.DocumentDate,ISNULL(f.DocumentNo,N''),ISNULL(st.StoreName,N'')" &
                     " ORDER BY h.DocumentType,h.FatoraID,ISNULL(h.StoreID,0)"
-                Dim groups = VelratoCapturedFinancialRead.Table(context.Source, groupSql, parameters.ToArray, False)
+                Dim groups = SilaCapturedFinancialRead.Table(context.Source, groupSql, parameters.ToArray, False)
                 groups.Columns.Add("MovementValue", GetType(Decimal))
                 groups.Columns.Add("SourceProblem", GetType(String))
                 Dim groupsByKey As New Dictionary(Of String, DataRow)(StringComparer.Ordinal)
@@ -167,7 +167,7 @@ Friend NotInheritable Class VelratoNativeInventoryCostReconciliation
 
                 Dim sourceSql = "SELECT h.IDNumber,h.FatoraID,h.DocumentType,ISNULL(h.StoreID,0) GroupStoreID," &
                     "h.InventoryCostTotal,h.ItemCost,h.Kmia,h.KmiaShra,h.KmiaPay,h.CurrID,h.CurrSarf" & sourceFrom & sourceWhere & extraWhere
-                Dim sourceRows = VelratoCapturedFinancialRead.Table(context.Source, sourceSql, parameters.ToArray, False)
+                Dim sourceRows = SilaCapturedFinancialRead.Table(context.Source, sourceSql, parameters.ToArray, False)
                 For Each row As DataRow In sourceRows.Rows
                     cancellation.ThrowIfCancellationRequested()
                     ' Uses the same FROM and WHERE as the group query, so each row's key is
@@ -189,12 +189,12 @@ Friend NotInheritable Class VelratoNativeInventoryCostReconciliation
                 Dim selectedGroupSql = "SELECT h.FatoraID,h.DocumentType,ISNULL(h.StoreID,0) AS GroupStoreID" &
                     sourceFrom & sourceWhere & extraWhere & selectedWhere &
                     " GROUP BY h.FatoraID,h.DocumentType,ISNULL(h.StoreID,0)"
-                Dim selectedGroups = VelratoCapturedFinancialRead.Table(context.Source, selectedGroupSql,
+                Dim selectedGroups = SilaCapturedFinancialRead.Table(context.Source, selectedGroupSql,
                                                                      parameters.ToArray, False)
                 Dim unfilteredGroupSql = "SELECT h.FatoraID,h.DocumentType,ISNULL(h.StoreID,0) AS GroupStoreID," &
                     "COUNT_BIG(*) AS TotalCount" & sourceFrom & sourceWhere &
                     " GROUP BY h.FatoraID,h.DocumentType,ISNULL(h.StoreID,0)"
-                Dim unfilteredGroups = VelratoCapturedFinancialRead.Table(context.Source, unfilteredGroupSql,
+                Dim unfilteredGroups = SilaCapturedFinancialRead.Table(context.Source, unfilteredGroupSql,
                                                                        parameters.ToArray, True)
                 ' Headers are read without the access filters but within the period, the branch
                 ' scope and sale or return sheets.
@@ -205,7 +205,7 @@ Friend NotInheritable Class VelratoNativeInventoryCostReconciliation
                     "FROM dbo.TblFatora f LEFT JOIN dbo.TblQaidNo q ON q.QaidID=f.QaidID " &
                     "WHERE f.DocumentDate>=@from AND f.DocumentDate<DATEADD(day,1,@to)" & filter &
                     " AND EXISTS(SELECT 1 FROM dbo.TblSheet s2 WHERE s2.SheetID=f.DocumentType AND s2.DocumentType IN(1,3))"
-                Dim headers = VelratoCapturedFinancialRead.Table(context.Source, headerSql, parameters.ToArray, False)
+                Dim headers = SilaCapturedFinancialRead.Table(context.Source, headerSql, parameters.ToArray, False)
 
                 Dim selectedDocs As New HashSet(Of String)(StringComparer.Ordinal)
                 For Each row As DataRow In selectedGroups.Rows
@@ -260,7 +260,7 @@ Friend NotInheritable Class VelratoNativeInventoryCostReconciliation
                             .Value = qaidIds(offset + index)
                         })
                     Next
-                    Dim legs = VelratoCapturedFinancialRead.Table(context.Source,
+                    Dim legs = SilaCapturedFinancialRead.Table(context.Source,
                         "SELECT q.* FROM dbo.TblQaid q WHERE q.QaidID IN(" & placeholders.ToString & ")",
                         batchParameters.ToArray, False)
                     For Each row As DataRow In legs.Rows
@@ -272,7 +272,7 @@ Friend NotInheritable Class VelratoNativeInventoryCostReconciliation
                         End If
                         rows.Add(row)
                     Next
-                    Dim mappedRows = VelratoCapturedFinancialRead.Table(context.Source,
+                    Dim mappedRows = SilaCapturedFinancialRead.Table(context.Source,
                         "SELECT c.* FROM dbo.TblInvoiceJournalCostLeg c WHERE c.QaidID IN(" & placeholders.ToString & ")",
                         batchParameters.ToArray, False)
                     For Each row As DataRow In mappedRows.Rows
@@ -288,12 +288,12 @@ Friend NotInheritable Class VelratoNativeInventoryCostReconciliation
 
                 Dim corrections As New HashSet(Of String)(StringComparer.Ordinal)
                 ' The correction table is optional. When it is absent, no group is excluded.
-                If Convert.ToInt64(VelratoCapturedFinancialRead.Scalar(context.Source,
+                If Convert.ToInt64(SilaCapturedFinancialRead.Scalar(context.Source,
                     "SELECT CASE WHEN OBJECT_ID(N'dbo.TblInventoryEffectiveMovementLink',N'U') IS NULL THEN 0 ELSE 1 END",
                     New SqlParameter() {}, False), CultureInfo.InvariantCulture) = 1 Then
                     ' Corrections are keyed by the movement line's store and limited to posted
                     ' sale or return documents in the period.
-                    Dim correctionRows = VelratoCapturedFinancialRead.Table(context.Source,
+                    Dim correctionRows = SilaCapturedFinancialRead.Table(context.Source,
                         "SELECT l.SourceFatoraID,l.SourceDocumentType,ISNULL(m.StoreID,0) AS GroupStoreID " &
                         "FROM dbo.TblInventoryEffectiveMovementLink l " &
                         "JOIN dbo.TblFatoraHaraka m ON m.IDNumber=l.SourceMovementID AND m.FatoraID=l.SourceFatoraID " &
@@ -372,14 +372,14 @@ Friend NotInheritable Class VelratoNativeInventoryCostReconciliation
                 result.ExtendedProperties("SliceNote") = "بيع ومردود بيع فقط، بالعملة الأساسية، مقابل أطراف القيد المثبتة تاريخيًا؛ ليست مطابقة رصيد المخزون الختامي مع حسابه."
                 ' The privacy level is read again after all reads. If it changed, the rows may mix
                 ' two levels, so the whole result is refused.
-                If VelratoNativeJournalAnalysis.DemandPrivacySession(context) <> privacyLevel Then
+                If SilaNativeJournalAnalysis.DemandPrivacySession(context) <> privacyLevel Then
                     Throw New UnauthorizedAccessException("تغير نطاق قراءة المستندات؛ أعد فتح التقرير.")
                 End If
                 reads.CompleteRead()
             End Using
         End Using
         ' Demanded again after the actor scope is left, before the result is returned.
-        VelratoReportStudioService.Demand(context)
+        SilaReportStudioService.Demand(context)
         Return result
     End Function
 

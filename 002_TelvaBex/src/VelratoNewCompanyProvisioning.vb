@@ -81,15 +81,15 @@ Public NotInheritable Class VelratoNewCompanyProvisioning
         End If
         ' A book seeding error stops provisioning before any later step runs. Every step up to
         ' the permission grant throws on failure. Schema creators never throw.
-        Dim bookError = VelratoCompanySeedService.SeedBooks(connectionString, False)
+        Dim bookError = SilaCompanySeedService.SeedBooks(connectionString, False)
         If bookError.Trim() <> "" Then
             Throw New InvalidOperationException(("تعذر إكمال بذر دفاتر الشركة الجديدة." & vbCrLf) + bookError)
         End If
         report.Steps.Add("بذر الدفاتر والعملة: تم")
         Dim extraSteps As New List(Of String)()
-        VelratoCompanySeedService.SeedExtraBooks(connectionString, extraSteps)
+        SilaCompanySeedService.SeedExtraBooks(connectionString, extraSteps)
         report.Steps.AddRange(extraSteps)
-        Dim prefixed = VelratoCompanySeedService.ApplyLetterPrefixes(connectionString)
+        Dim prefixed = SilaCompanySeedService.ApplyLetterPrefixes(connectionString)
         report.Steps.Add("بوادئ الدفاتر: أعطيت " + prefixed.ToString(CultureInfo.InvariantCulture) + " دفترًا بادئته")
         ApplySettingsDefaults(connectionString)
         report.Steps.Add("الإعدادات الصريحة: تمت")
@@ -107,12 +107,12 @@ Public NotInheritable Class VelratoNewCompanyProvisioning
         ' Case-insensitive, so names read from sys.columns match catalog names written in any
         ' case.
         Dim known As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
-        For Each def In VelratoPermissionCatalog.All
+        For Each def In SilaPermissionCatalog.All
             If def.LegacyFields Is Nothing Then Continue For
             For Each column In def.LegacyFields
                 If Not String.IsNullOrWhiteSpace(column) Then
                     known.Add(column.Trim())
-                    Dim aliasColumn As String = VelratoPermissionCatalog.LegacyColumnAlias(column.Trim())
+                    Dim aliasColumn As String = SilaPermissionCatalog.LegacyColumnAlias(column.Trim())
                     ' The alias is added too, so either spelling of a legacy column matches.
                     If aliasColumn <> String.Empty Then known.Add(aliasColumn)
                 End If
@@ -146,7 +146,7 @@ Public NotInheritable Class VelratoNewCompanyProvisioning
             Dim reason As String = Nothing
             ' Only the four reason prefixes block a grant. An exclusion with any other reason
             ' is still granted if the catalog knows the column.
-            If VelratoPermissionCatalog.Exclusions.TryGetValue(column, reason) AndAlso IsNonGrantExclusion(reason) Then Continue For
+            If SilaPermissionCatalog.Exclusions.TryGetValue(column, reason) AndAlso IsNonGrantExclusion(reason) Then Continue For
             selected.Add(column)
         Next
         Return selected
@@ -161,7 +161,7 @@ Public NotInheritable Class VelratoNewCompanyProvisioning
         Dim known As HashSet(Of String) = KnownPermissionColumns()
         For Each column In columnNames
             ' Any column in Exclusions, whatever its reason, is treated as classified here.
-            If Not String.IsNullOrWhiteSpace(column) AndAlso Not known.Contains(column) AndAlso Not VelratoPermissionCatalog.Exclusions.ContainsKey(column) Then unclassified.Add(column)
+            If Not String.IsNullOrWhiteSpace(column) AndAlso Not known.Contains(column) AndAlso Not SilaPermissionCatalog.Exclusions.ContainsKey(column) Then unclassified.Add(column)
         Next
         Return unclassified
     End Function
@@ -264,9 +264,9 @@ Public NotInheritable Class VelratoNewCompanyProvisioning
     Private Shared Sub RunLazySchemaCreators(connectionString As String, report As Report)
         RunCreator(report, "القوائم المالية", Sub() VelratoNewCompanyProvisioning.RecordTextError(VelratoFinancialStatementsSchemaService.EnsureSchema(connectionString)))
         RunCreator(report, "إقفال السنة المالية", Sub() VelratoNewCompanyProvisioning.RecordTextError(VelratoFiscalYearClosingService.EnsureSchema(connectionString)))
-        RunCreator(report, "واتساب", Sub() VelratoWhatsAppMigrationService.EnsureSchema(connectionString))
-        RunCreator(report, "صلاحيات سيلا (تحقق البنية)", Sub() VelratoNewCompanyProvisioning.RecordTextError(VelratoPermissionV2SchemaService.EnsureSchema(connectionString, 0L)))
-        RunCreator(report, "مركز الأرشيف", Sub() VelratoArchiveCenterSchema.Ensure(connectionString))
+        RunCreator(report, "واتساب", Sub() SilaWhatsAppMigrationService.EnsureSchema(connectionString))
+        RunCreator(report, "صلاحيات سيلا (تحقق البنية)", Sub() VelratoNewCompanyProvisioning.RecordTextError(SilaPermissionV2SchemaService.EnsureSchema(connectionString, 0L)))
+        RunCreator(report, "مركز الأرشيف", Sub() SilaArchiveCenterSchema.Ensure(connectionString))
         RunCreator(report, "مراجعات الأرشيف", Sub()
                                                     ' The store is built only to call EnsureSchema. The
                                                     ' zero ids, the empty Guid and the empty callback
@@ -285,7 +285,7 @@ Public NotInheritable Class VelratoNewCompanyProvisioning
                                                           Dim store = New SilaReligiousSettingsRepository(connectionString)
                                                           store.EnsureSchema()
                                                       End Sub)
-        RunCreator(report, "تسليم تقارير الاستوديو", Sub() VelratoReportStudioDelivery.EnsureSchema(connectionString))
+        RunCreator(report, "تسليم تقارير الاستوديو", Sub() SilaReportStudioDelivery.EnsureSchema(connectionString))
         RunCreator(report, "بحث الأصناف (تحقق الاكتمال)", Sub()
                                                               Using connection As New SqlConnection(connectionString)
                                                                   connection.Open()
@@ -293,7 +293,7 @@ Public NotInheritable Class VelratoNewCompanyProvisioning
                                                                   ' here. Its continuations stay off the caller's
                                                                   ' synchronization context, and its exceptions reach
                                                                   ' RunCreator through GetResult.
-                                                                  Task.Run(Function() VelratoItemMasterQueryHelper.EnsureSearchSchemaAsync(connection, Threading.CancellationToken.None)).GetAwaiter().GetResult()
+                                                                  Task.Run(Function() SilaItemMasterQueryHelper.EnsureSearchSchemaAsync(connection, Threading.CancellationToken.None)).GetAwaiter().GetResult()
                                                               End Using
                                                           End Sub)
         ' صانعون يُبنى اتصالهم بقاعدة الجلسة (OBJ) أو يحتاجون واجهة أو جلسة، فلا يعملون قبل

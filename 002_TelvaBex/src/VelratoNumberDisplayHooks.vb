@@ -325,7 +325,7 @@ Public NotInheritable Class VelratoNumberDisplayHooks
                                  "RptFinancialVoucher", "RptFatoraReceipt", "RptShiftGridReport",
                                  "RptShiftHospitalCloseA4", "RptShiftAllDetailsA4",
                                  "RptShiftThermalClose", "RptProjectStatement"}, reportName, StringComparer.Ordinal) OrElse
-            Enumerable.Any(VelratoExplicitReportNumberBindings.AllReviewed(),
+            Enumerable.Any(SilaExplicitReportNumberBindings.AllReviewed(),
                            Function(spec) spec.Family = reportName)
 
         If reportHasOverrides AndAlso Not reportRegistered Then result.Diagnostics.Add("ReportFamilyUnregistered:" & reportName)
@@ -497,7 +497,7 @@ Public NotInheritable Class VelratoNumberDisplayHooks
                                                  result As OutputResult, ByRef expression As String, ByRef format As String) As Boolean
         ' Reviewed specs match on family and on the expression with whitespace removed. A spec for
         ' this exact control wins.
-        Dim matches = VelratoExplicitReportNumberBindings.AllReviewed().Where(
+        Dim matches = SilaExplicitReportNumberBindings.AllReviewed().Where(
             Function(spec) spec.Family = report.GetType().Name AndAlso
                            Canonical(spec.Expression) = Canonical(baseline.Expression)).ToArray()
         Dim reviewed = matches.FirstOrDefault(Function(s) s.Control = baseline.Label.Name)
@@ -741,7 +741,7 @@ Public NotInheritable Class VelratoNumberDisplayHooks
         Dim parameter As String = Nothing
         Dim numericTable As String = Nothing
         If Not SimpleBinding(report.GetType().Name, operand, kind, field, parameter) Then
-            Dim matches = VelratoExplicitReportNumberBindings.AllReviewed().Where(
+            Dim matches = SilaExplicitReportNumberBindings.AllReviewed().Where(
                 Function(spec) spec.Family = report.GetType().Name AndAlso
                                Canonical(spec.Expression) = Canonical(operand)).ToArray()
             Dim mapped = matches.FirstOrDefault(Function(s) s.Control = baseline.Label.Name)
@@ -777,7 +777,7 @@ Public NotInheritable Class VelratoNumberDisplayHooks
                             NumericField(report, baseline.Label, field) OrElse
                             NumericField(report, baseline.Label, "__Number_" & field))
             Else
-                Dim reviewedMatches = VelratoExplicitReportNumberBindings.AllReviewed().Where(
+                Dim reviewedMatches = SilaExplicitReportNumberBindings.AllReviewed().Where(
                     Function(spec) spec.Family = report.GetType().Name AndAlso
                                    Canonical(spec.Expression) = Canonical(baseline.Expression)).ToArray()
                 Dim reviewed = reviewedMatches.FirstOrDefault(Function(s) s.Control = baseline.Label.Name)
@@ -893,7 +893,7 @@ Public NotInheritable Class VelratoNumberDisplayHooks
         Dim field = match.Groups(1).Value
         Dim kind As VelratoNumberKind
         ' An unmapped field returns False so the caller can report the label as unregistered.
-        If Not VelratoNumberGlobalHooks.Fields.TryGetValue(field, kind) Then Return False
+        If Not SilaNumberGlobalHooks.Fields.TryGetValue(field, kind) Then Return False
         ' A mapped field without an override is claimed but left as authored.
         If Not context.Formats.GetOverride(kind).HasValue Then Return True
         If format IsNot Nothing AndAlso format.Length > 0 AndAlso String.IsNullOrWhiteSpace(format) Then Return True

@@ -133,7 +133,7 @@ Public NotInheritable Class VelratoOfflineAutoSync
         End If
         ' Manual always wins: while one is running the automatic pass starts
         ' nothing and reports busy at once (skips are not queued).
-        If VelratoOfflineSyncRunner.IsRunning OrElse Interlocked.CompareExchange(_active, 1, 0) <> 0 Then
+        If SilaOfflineSyncRunner.IsRunning OrElse Interlocked.CompareExchange(_active, 1, 0) <> 0 Then
             ' Reached when the runner reports a pass or this instance already holds _active.
             ' CompareExchange claims the slot atomically, so two triggers at once cannot both
             ' start.
@@ -174,7 +174,7 @@ Public NotInheritable Class VelratoOfflineAutoSync
                     status = New VelratoOfflineRunnerStatus() With
                         {.Result = "store_busy", .LastRunUtc = DateTime.UtcNow}
                 Else
-                    status = VelratoOfflineSyncRunner.RunCycle(store, options, token)
+                    status = SilaOfflineSyncRunner.RunCycle(store, options, token)
                 End If
             End Using
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException

@@ -189,7 +189,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
                  SilaDeskMode.StockTransfer, SilaDeskMode.StockIssue, _
                  SilaDeskMode.StockReceipt, SilaDeskMode.StockOpening
                 Return _
-                    VelratoPermissionCatalog.DocumentPermissionKey(EngineKind(mode), "approve")
+                    SilaPermissionCatalog.DocumentPermissionKey(EngineKind(mode), "approve")
             Case SilaDeskMode.Journal, SilaDeskMode.CashSettlement, _
                  SilaDeskMode.CardSettlement
                 Return "accounting.journal.approve"
@@ -197,10 +197,10 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
                 ' Receipt kinds 19 and 20 are also the ones HasKindRight checks for the currency
                 ' create rights.
                 Return _
-                    VelratoPermissionCatalog.ReceiptPermissionKey(19L, "approve")
+                    SilaPermissionCatalog.ReceiptPermissionKey(19L, "approve")
             Case SilaDeskMode.CurrencySale
                 Return _
-                    VelratoPermissionCatalog.ReceiptPermissionKey(20L, "approve")
+                    SilaPermissionCatalog.ReceiptPermissionKey(20L, "approve")
             Case SilaDeskMode.Voucher
                 Return "accounting.financialtxn.approve"
             Case SilaDeskMode.StockCount
@@ -240,7 +240,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
         Dim key As String = SnapshotApproveKey(mode)
         If String.IsNullOrEmpty(key) Then Return False
         Return _snapshot.Can(key) OrElse _
-               (VelratoOfflineActor.IsVelratoAdministrator(_userNo))
+               (SilaOfflineActor.IsVelratoAdministrator(_userNo))
     End Function
 
     ''' <summary>
@@ -251,24 +251,24 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
             ' Sale, sale return and purchase invoice test "access" on fixed kinds 1, 3 and 2
             ' rather than EngineKind. The other document modes test "create".
             Case SilaDeskMode.Sale
-                Return _snapshot.Can(VelratoPermissionCatalog.DocumentPermissionKey(1L, "access"))
+                Return _snapshot.Can(SilaPermissionCatalog.DocumentPermissionKey(1L, "access"))
             Case SilaDeskMode.SaleReturn
-                Return _snapshot.Can(VelratoPermissionCatalog.DocumentPermissionKey(3L, "access"))
+                Return _snapshot.Can(SilaPermissionCatalog.DocumentPermissionKey(3L, "access"))
             Case SilaDeskMode.PurchaseInvoice
-                Return _snapshot.Can(VelratoPermissionCatalog.DocumentPermissionKey(2L, "access"))
+                Return _snapshot.Can(SilaPermissionCatalog.DocumentPermissionKey(2L, "access"))
             Case SilaDeskMode.Collection, SilaDeskMode.Payment, _
                  SilaDeskMode.Transfer
                 ' Receipts need both create and approve on the same kind. A user who can only
                 ' create sees no books.
                 Dim _K As Integer = EngineKind(mode)
-                Return _snapshot.Can(VelratoPermissionCatalog.ReceiptPermissionKey(_K, "create")) AndAlso _
-                       _snapshot.Can(VelratoPermissionCatalog.ReceiptPermissionKey(_K, "approve"))
+                Return _snapshot.Can(SilaPermissionCatalog.ReceiptPermissionKey(_K, "create")) AndAlso _
+                       _snapshot.Can(SilaPermissionCatalog.ReceiptPermissionKey(_K, "approve"))
             Case SilaDeskMode.PurchaseReturn, SilaDeskMode.PurchaseQuotation, _
                  SilaDeskMode.PurchaseOrder, SilaDeskMode.SaleQuotation, _
                  SilaDeskMode.SupplyOrder, SilaDeskMode.StockTransfer, _
                  SilaDeskMode.StockIssue, SilaDeskMode.StockReceipt, _
                  SilaDeskMode.StockOpening
-                If Not _snapshot.Can(VelratoPermissionCatalog.DocumentPermissionKey(EngineKind(mode), "create")) Then Return False
+                If Not _snapshot.Can(SilaPermissionCatalog.DocumentPermissionKey(EngineKind(mode), "create")) Then Return False
                 ' Supply and purchase orders also need their module access right on top of create.
                 If mode = SilaDeskMode.SupplyOrder Then Return _snapshot.Can("sales.supplyorder.access")
                 If mode = SilaDeskMode.PurchaseOrder Then Return _snapshot.Can("purchases.purchaseorder.access")
@@ -276,9 +276,9 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
             Case SilaDeskMode.Journal
                 Return _snapshot.Can("accounting.journal.access")
             Case SilaDeskMode.CurrencyPurchase
-                Return _snapshot.Can(VelratoPermissionCatalog.ReceiptPermissionKey(19L, "create"))
+                Return _snapshot.Can(SilaPermissionCatalog.ReceiptPermissionKey(19L, "create"))
             Case SilaDeskMode.CurrencySale
-                Return _snapshot.Can(VelratoPermissionCatalog.ReceiptPermissionKey(20L, "create"))
+                Return _snapshot.Can(SilaPermissionCatalog.ReceiptPermissionKey(20L, "create"))
             Case SilaDeskMode.Voucher
                 Return _snapshot.Can("accounting.financialtxn.create") AndAlso _
                        _snapshot.Can("accounting.financialtxn.access")

@@ -39,7 +39,7 @@ Public NotInheritable Class VelratoOfflineDeviceState
         Dim obj As New JObject
         obj("v") = New JValue(1L)                                      '# schema
         obj("stopped") = New JValue(stopped)
-        obj("updated_utc") = New JValue(VelratoOfflineLogin.FormatUtc(DateTime.UtcNow))
+        obj("updated_utc") = New JValue(SilaOfflineLogin.FormatUtc(DateTime.UtcNow))
         ' GetBytes emits no BOM, so the strict reader decodes this.
         store.WriteProtected(FileName, Encoding.UTF8.GetBytes(obj.ToString(Newtonsoft.Json.Formatting.None)))
     End Sub

@@ -283,7 +283,7 @@ Public NotInheritable Class VelratoOfflineFileSync
         facts("sha256") = New JValue(digestHex)
         facts("v") = New JValue(1L)
         Dim payload As String = VelratoOfflineCanonicalJson.Write(facts)
-        Dim captured As DateTime = VelratoOfflineSeal.TruncateToSecond(createdUtc)
+        Dim captured As DateTime = SilaOfflineSeal.TruncateToSecond(createdUtc)
         ' Seq and Ref are derived from count, not from a queue seq. CheckTrailer looks only at
         ' kind, device and the payload facts.
         Dim entry As New SilaOfflineEntry() With {
@@ -299,8 +299,8 @@ Public NotInheritable Class VelratoOfflineFileSync
         entry.PayloadHash = VelratoOfflineCanonicalJson.PayloadHashSql(payload)
         ' Zero seals and an empty signature on the entry itself. The envelope that
         ' store.Export produces is what the import verifies and decrypts.
-        entry.PrevSeal = VelratoOfflineSeal.ZeroSeal
-        entry.Seal = VelratoOfflineSeal.ZeroSeal
+        entry.PrevSeal = SilaOfflineSeal.ZeroSeal
+        entry.Seal = SilaOfflineSeal.ZeroSeal
         entry.Signature = String.Empty
         entry.App = "filesync"
         Return entry
@@ -345,10 +345,10 @@ Public NotInheritable Class VelratoOfflineFileSync
             If Not asService Then
                 ' Desktop imports check the actor and the sync-center permission before the
                 ' file is touched.
-                If Not VelratoOfflineActor.IsKnownActor(actorUserNo) Then
+                If Not SilaOfflineActor.IsKnownActor(actorUserNo) Then
                     Return Refuse(result, "not_allowed")
                 End If
-                Dim gate As New VelratoWebSyncCenterService(connectionString, actorUserNo)
+                Dim gate As New SilaWebSyncCenterService(connectionString, actorUserNo)
                 If Not gate.CanManage() Then Return Refuse(result, "not_allowed")
             End If
             If String.IsNullOrWhiteSpace(filePath) OrElse Not File.Exists(filePath) Then
@@ -450,7 +450,7 @@ Public NotInheritable Class VelratoOfflineFileSync
             End If
         Next
         Dim code As String = codeSb.ToString()
-        If Not VelratoOfflineSeal.IsValidDeviceCode(code) Then Return "bad_header"
+        If Not SilaOfflineSeal.IsValidDeviceCode(code) Then Return "bad_header"
         Dim count As Long = VelratoOfflineCrypto.ReadUInt32BE(h, 80)
         ' count is bounded by MaxEntries here, before the record list is presized with it.
         If count > Math.Max(1, opts.MaxEntries) Then Return "too_many_entries"
@@ -660,7 +660,7 @@ Public NotInheritable Class VelratoOfflineFileSync
                 For i As Integer = 0 To records.Count - 1
                     opts.Token.ThrowIfCancellationRequested()
                     Dim rec As RecordRef = records(i)
-                    Dim entryResult As New VelratoOfflineFileEntryResult With {.Seq = rec.Seq}
+                    Dim entryResult As New SilaOfflineFileEntryResult With {.Seq = rec.Seq}
                     ' Bodies are re-read by offset rather than kept from the first pass, so
                     ' memory holds one record at a time. The stream was opened with
                     ' FileShare.Read, which denies other writers while it stays open.

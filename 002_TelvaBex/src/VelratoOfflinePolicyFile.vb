@@ -32,7 +32,7 @@ Public NotInheritable Class VelratoOfflinePolicyFile
         obj("max_days") = New JValue(Math.Max(0L, CLng(maxDays)))
         ' Stored as 1 or 0; Read treats only 1 as automatic.
         obj("on_loss") = New JValue(If(onLossAutomatic, 1L, 0L))
-        obj("updated_utc") = New JValue(VelratoOfflineLogin.FormatUtc(DateTime.UtcNow))
+        obj("updated_utc") = New JValue(SilaOfflineLogin.FormatUtc(DateTime.UtcNow))
         store.WriteProtected(FileName, Encoding.UTF8.GetBytes(obj.ToString(Newtonsoft.Json.Formatting.None)))
     End Sub
 
@@ -57,7 +57,7 @@ Public NotInheritable Class VelratoOfflinePolicyFile
             Return New Values With {
                 .MaxDays = CInt(Math.Max(0L, Math.Min(36500L, obj.Value(Of Long)("max_days")))),
                 .OnLossAutomatic = obj.Value(Of Long)("on_loss") = 1L,
-                .UpdatedUtc = VelratoOfflineLogin.ParseUtc(obj.Value(Of String)("updated_utc"))}
+                .UpdatedUtc = SilaOfflineLogin.ParseUtc(obj.Value(Of String)("updated_utc"))}
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             Return Nothing
         End Try
@@ -93,7 +93,7 @@ Public NotInheritable Class VelratoOfflinePolicyFile
             ' With no machine hash TryOpenStore is used, otherwise OpenStoreAnyState. If the
             ' store comes back as Nothing, Read returns Nothing and the cap is 0.
             Using store As VelratoOfflineStore = If(String.IsNullOrEmpty(machineHash),
-                                                 VelratoOfflineDesk.TryOpenStore(rootFolder, companyKey, openError),
+                                                 SilaOfflineDesk.TryOpenStore(rootFolder, companyKey, openError),
                                                  VelratoOfflineShell.OpenStoreAnyState(rootFolder, companyKey, machineHash, openError))
                 Return ReadSignInPolicy(store)
             End Using

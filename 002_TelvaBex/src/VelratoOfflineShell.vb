@@ -29,10 +29,10 @@ Public NotInheritable Class VelratoOfflineShell
     End Property
     Private Shared Function SwitchOn() As Boolean
         ' This is off whenever Web is unavailable, regardless of the settings switch.
-        Return VelratoWebAvailability.IsAvailable AndAlso VelratoOfflineDesk.DesktopOfflineSwitchOn(TelvaBexModule.ProgDr)
+        Return SilaWebAvailability.IsAvailable AndAlso SilaOfflineDesk.DesktopOfflineSwitchOn(TelvaBexModule.ProgDr)
     End Function
     Private Shared Function StoreProvisioned() As Boolean
-        Return VelratoOfflineDesk.HasProvisionedStore(VelratoOfflineDesk.CurrentCompanyKey())
+        Return SilaOfflineDesk.HasProvisionedStore(SilaOfflineDesk.CurrentCompanyKey())
     End Function
     ''' <summary>How the runner talks to Web now.</summary>
     Public Shared Function BuildRunnerOptions() As VelratoOfflineRunnerOptions
@@ -49,7 +49,7 @@ Public NotInheritable Class VelratoOfflineShell
     Private Shared Function OpenForCycle() As VelratoOfflineStore
         Dim reason As String = String.Empty
         ' This returns Nothing when the store cannot be opened, and the reason is dropped.
-        Return VelratoOfflineDesk.TryOpenStore(VelratoOfflineDesk.CurrentCompanyKey(), reason)
+        Return SilaOfflineDesk.TryOpenStore(SilaOfflineDesk.CurrentCompanyKey(), reason)
     End Function
     Private Shared Function CreateEnvironment(host As VelratoOfflineHost) As VelratoOfflineAutoSyncEnvironment
         Dim uiContext As SynchronizationContext = SynchronizationContext.Current
@@ -79,7 +79,7 @@ Public NotInheritable Class VelratoOfflineShell
         ' Nothing starts unless the switch is on and this company's store is provisioned. When
         ' entries are retired, only older waiting work is sent.
         If SwitchOn() AndAlso StoreProvisioned() Then
-            If Not VelratoOfflineDeskRetirement.EntriesRetired Then
+            If Not SilaOfflineDeskRetirement.EntriesRetired Then
                 EnsureAutoSync()
                 _autoSync.Start()
             Else
@@ -95,7 +95,7 @@ Public NotInheritable Class VelratoOfflineShell
     End Property
     ''' <summary>Starts a quiet drain, if work may be waiting, without probing Web.</summary>
     Private Shared Sub BeginQuietDrain()
-        If _draining OrElse VelratoOfflineDeskRetirement.IsRetired(VelratoOfflineDeskRetirement.CurrentFolder()) Then Return
+        If _draining OrElse SilaOfflineDeskRetirement.IsRetired(SilaOfflineDeskRetirement.CurrentFolder()) Then Return
         ' The context is captured here, on the calling thread, because the Task.Run body runs on a
         ' pool thread, where SynchronizationContext.Current is normally Nothing.
         Dim uiContext As SynchronizationContext = SynchronizationContext.Current
@@ -103,7 +103,7 @@ Public NotInheritable Class VelratoOfflineShell
                      Dim keep As Boolean = True
                      Try
                          Using store As VelratoOfflineStore = OpenForCycle()
-                             keep = VelratoOfflineDeskRetirement.KeepDraining(store)
+                             keep = SilaOfflineDeskRetirement.KeepDraining(store)
                          End Using
                      Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
                          keep = True
@@ -151,7 +151,7 @@ Public NotInheritable Class VelratoOfflineShell
                      Dim keep As Boolean = True
                      Try
                          Using store As VelratoOfflineStore = OpenForCycle()
-                             keep = VelratoOfflineDeskRetirement.KeepDraining(store)
+                             keep = SilaOfflineDeskRetirement.KeepDraining(store)
                          End Using
                      Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
                          keep = True
@@ -181,7 +181,7 @@ Public NotInheritable Class VelratoOfflineShell
             Return
         End If
         If status IsNot Nothing AndAlso String.Equals(status.Result, "ok", StringComparison.Ordinal) Then
-            VelratoOfflineDesk.RefreshLicenceCard()
+            SilaOfflineDesk.RefreshLicenceCard()
         End If
         If _host Is Nothing OrElse _host.SetWaiting Is Nothing Then Return
         ' SetWaiting exceptions are swallowed so they do not reach the StatusChanged raiser.
@@ -192,7 +192,7 @@ Public NotInheritable Class VelratoOfflineShell
     End Sub
     ''' <summary>Module-level seam that reports each Web probe result (online and offline).</summary>
     Public Shared Sub OnProbe(ok As Boolean)
-        If VelratoOfflineDeskRetirement.EntriesRetired Then Return
+        If SilaOfflineDeskRetirement.EntriesRetired Then Return
         If _coordinator Is Nothing Then
             ' The coordinator is created on the first failed probe, and only when there is a host
             ' and the switch is on. Successful probes before that are ignored. Once it exists,
@@ -246,14 +246,14 @@ Public NotInheritable Class VelratoOfflineShell
         End Try
     End Function
     Public Shared Function UserHasOfflineData(rootFolder As String, companyKey As String, userNo As Long) As Boolean
-        If Not VelratoOfflineActor.IsKnownActor(userNo) OrElse String.IsNullOrEmpty(companyKey) Then Return False
+        If Not SilaOfflineActor.IsKnownActor(userNo) OrElse String.IsNullOrEmpty(companyKey) Then Return False
         Try
             Dim storeFolder As String = IO.Path.Combine(rootFolder, companyKey)
             ' Any forward slashes in FileName are turned into backslashes before combining.
             ' Non-administrators also need a login verifier file, for example login\42.vrf for
             ' user 42.
             Return IO.File.Exists(IO.Path.Combine(storeFolder, VelratoOfflineSnapshot.FileName(userNo).Replace("/"c, "\"c))) AndAlso
-                   (VelratoOfflineActor.IsVelratoAdministrator(userNo) OrElse
+                   (SilaOfflineActor.IsVelratoAdministrator(userNo) OrElse
                     IO.File.Exists(IO.Path.Combine(storeFolder, "login", userNo.ToString(CultureInfo.InvariantCulture) & ".vrf")))
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             ' Any failure, including invalid path characters, reads as no offline data.
@@ -275,7 +275,7 @@ Public NotInheritable Class VelratoOfflineShell
     Private Shared Function CreateLossEnvironment() As VelratoOfflineLossEnvironment
         Return New VelratoOfflineLossEnvironment() With {
             .Eligible = Function() SwitchOn() AndAlso StoreProvisioned(),
-            .HasOfflineData = Function() UserHasOfflineData(VelratoOfflineStore.DefaultRoot(), VelratoOfflineDesk.CurrentCompanyKey(), CurrentUserNo()),
+            .HasOfflineData = Function() UserHasOfflineData(VelratoOfflineStore.DefaultRoot(), SilaOfflineDesk.CurrentCompanyKey(), CurrentUserNo()),
             .AutomaticMode = AddressOf AutomaticFromSettings,
             .UserAvailable = AddressOf UserAvailableNow,
             .Ask = Function() VelratoOfflineDialogs.AskContinueOffline(If(_host Is Nothing, Nothing, _host.Owner)),
@@ -312,17 +312,17 @@ Public NotInheritable Class VelratoOfflineShell
             userName = String.Empty
         End Try
         ' Administrators always open under the fixed name "Administrator", whatever UserDr holds.
-        If VelratoOfflineActor.IsVelratoAdministrator(userNo) Then userName = "Administrator"
-        Dim session As SilaOfflineSession = BuildSession(VelratoOfflineStore.DefaultRoot(), VelratoOfflineDesk.CurrentCompanyKey(), userNo, userName)
-        If session IsNot Nothing Then VelratoOfflineDesk.OpenDesk(session)
+        If SilaOfflineActor.IsVelratoAdministrator(userNo) Then userName = "Administrator"
+        Dim session As SilaOfflineSession = BuildSession(VelratoOfflineStore.DefaultRoot(), SilaOfflineDesk.CurrentCompanyKey(), userNo, userName)
+        If session IsNot Nothing Then SilaOfflineDesk.OpenDesk(session)
     End Sub
     Public Shared Function BuildSession(rootFolder As String, companyKey As String, userNo As Long, userName As String) As SilaOfflineSession
-        If Not VelratoOfflineActor.IsKnownActor(userNo) Then Return Nothing
+        If Not SilaOfflineActor.IsKnownActor(userNo) Then Return Nothing
         Dim reason As String = String.Empty
-        Using store As VelratoOfflineStore = VelratoOfflineDesk.TryOpenStore(rootFolder, companyKey, reason)
+        Using store As VelratoOfflineStore = SilaOfflineDesk.TryOpenStore(rootFolder, companyKey, reason)
             ' The open failure reason is discarded, so callers only see Nothing.
             If store Is Nothing Then Return Nothing
-            Dim company As SilaOfflineCompanyCard = VelratoOfflineLogin.TryReadCompanyCard(store)
+            Dim company As SilaOfflineCompanyCard = SilaOfflineLogin.TryReadCompanyCard(store)
             ' A store without a company card still gives a session, with a card holding only the
             ' key.
             If company Is Nothing Then company = New SilaOfflineCompanyCard() With {.CompanyKey = companyKey}
@@ -384,7 +384,7 @@ Public NotInheritable Class VelratoOfflineShell
             If provision.Status = "ok" AndAlso deviceName IsNot Nothing Then
                 outcome.DeviceName = TryNameDevice(connectionString, store.Device.DeviceKey, deviceName, actor)
             End If
-            VelratoOfflineLogin.RememberCompany(store, displayName, server, database, displayName)
+            SilaOfflineLogin.RememberCompany(store, displayName, server, database, displayName)
             If licenceWriter IsNot Nothing Then
                 Try
                     licenceWriter(store)
@@ -394,29 +394,29 @@ Public NotInheritable Class VelratoOfflineShell
             End If
             ' This stays MinValue when the signed-in user's snapshot is not built or fails.
             Dim shelfSavedUtc As DateTime = DateTime.MinValue
-            If VelratoOfflineActor.IsKnownActor(userNo) Then
+            If SilaOfflineActor.IsKnownActor(userNo) Then
                 Try
                     Dim shelf As VelratoOfflineSnapshot =
-                        VelratoOfflineSnapshotBuilder.Build(connectionString, userNo, branchId, cancel, Nothing)
+                        SilaOfflineSnapshotBuilder.Build(connectionString, userNo, branchId, cancel, Nothing)
                     shelf.Save(store)
                     shelfSavedUtc = shelf.BuiltUtc
-                Catch ex As VelratoOfflineSnapshotException
+                Catch ex As SilaOfflineSnapshotException
                     outcome.Message = ex.Code
                 End Try
             End If
             ' For non-administrators, the user-0 snapshot is also saved. Its failure is only
             ' traced.
-            If Not VelratoOfflineActor.IsVelratoAdministrator(userNo) Then
+            If Not SilaOfflineActor.IsVelratoAdministrator(userNo) Then
                 Try
-                    VelratoOfflineSnapshotBuilder.Build(connectionString, 0, branchId, cancel, Nothing).Save(store)
-                Catch ex As VelratoOfflineSnapshotException
+                    SilaOfflineSnapshotBuilder.Build(connectionString, 0, branchId, cancel, Nothing).Save(store)
+                Catch ex As SilaOfflineSnapshotException
                     Trace.TraceWarning("VELRATO_DESKTOP_OFFLINE_ADMIN_SNAPSHOT_FAILED " & ex.Code)
                 End Try
             End If
             If prepareUsers Then
                 Try
-                    outcome.Users = VelratoOfflineUsers.Prepare(connectionString, store,
-                        New VelratoOfflineUserPrepareOptions() With {
+                    outcome.Users = SilaOfflineUsers.Prepare(connectionString, store,
+                        New SilaOfflineUserPrepareOptions() With {
                             .PcBranchId = branchId,
                             .SignedInUserNo = userNo,
                             .SignedInSnapshotUtc = shelfSavedUtc},
@@ -438,7 +438,7 @@ Public NotInheritable Class VelratoOfflineShell
             If Not Guid.TryParse(deviceKey, deviceId) Then Return Nothing
             Using connection As New SqlConnection(connectionString)
                 connection.Open()
-                Return VelratoWebSyncCenterService.WriteDeviceName(connection, deviceId, deviceName, actor)
+                Return SilaWebSyncCenterService.WriteDeviceName(connection, deviceId, deviceName, actor)
             End Using
         Catch ex As Exception When TypeOf ex Is SqlException OrElse TypeOf ex Is InvalidOperationException
             Return Nothing
@@ -459,7 +459,7 @@ Public NotInheritable Class VelratoOfflineShell
             ' store is disposed.
             folder = store.Folder
         End Using
-        If Not VelratoReferenceManager.RemoveForFolder(folder).Ok Then Return "reference"
+        If Not SilaReferenceManager.RemoveForFolder(folder).Ok Then Return "reference"
         Try
             ' OfflineRemoved sits beside the root, so root C:\Data\Offline\ gives
             ' C:\Data\OfflineRemoved. The target name is the key, a hyphen and a 14-digit UTC

@@ -897,7 +897,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
         ' must stay in step. A book that fails it marks no cost as changed.
         If pardaftar Is Nothing OrElse pardaftar.Kind <> 2 _
             OrElse pardaftar.StopsMovement _
-            OrElse Not Can(VelratoPermissionCatalog.DocumentPermissionKey(
+            OrElse Not Can(SilaPermissionCatalog.DocumentPermissionKey(
                 2L, "approve")) Then Return
 
         Dim currencyId As Integer = ToInt(body("currency_id"))
@@ -1056,7 +1056,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
             Dim pardaftar As SilaSnapBook = FindBook(ToLong(body("sheet_id")))
             If pardaftar Is Nothing OrElse pardaftar.Kind <> 2 _
                 OrElse pardaftar.StopsMovement _
-                OrElse Not Can(VelratoPermissionCatalog.DocumentPermissionKey(
+                OrElse Not Can(SilaPermissionCatalog.DocumentPermissionKey(
                     2L, "approve")) Then Return
             isBack = True
         Else
@@ -1960,10 +1960,10 @@ Public NotInheritable Class VelratoOfflineSnapshot
             it.Units = units
 
             Dim barcodeRows As JArray = DirectCast(ir(11), JArray)
-            Dim barcodes(barcodeRows.Count - 1) As VelratoSnapBarcode
+            Dim barcodes(barcodeRows.Count - 1) As SilaSnapBarcode
             For bi As Integer = 0 To barcodeRows.Count - 1
                 Dim bcr As JArray = DirectCast(barcodeRows(bi), JArray)
-                barcodes(bi) = New VelratoSnapBarcode() With {
+                barcodes(bi) = New SilaSnapBarcode() With {
                     .Code = bcr(0).Value(Of String)(),
                     .UnitId = bcr(1).Value(Of Integer)()}
             Next

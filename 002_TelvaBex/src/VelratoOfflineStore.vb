@@ -88,7 +88,7 @@ Public NotInheritable Class VelratoOfflineStore
     ''' <summary>
     ''' The seal of the chain tip. ZeroSeal while the store holds no entry.
     ''' </summary>
-    Private _lastSeal As String = VelratoOfflineSeal.ZeroSeal
+    Private _lastSeal As String = SilaOfflineSeal.ZeroSeal
     Private _lastUtc As Date = Date.MinValue
     Private _gapsFilled As Integer
     Private _statesRebuilt As Integer
@@ -163,13 +163,13 @@ Public NotInheritable Class VelratoOfflineStore
             ElseIf i = 0 Then
                 ' The first mirror is copied immediately.
                 Try
-                    VelratoOfflineSecondCopy.CopyNow(filePath, dest)
+                    SilaOfflineSecondCopy.CopyNow(filePath, dest)
                 Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is UnauthorizedAccessException OrElse TypeOf ex Is ArgumentException OrElse TypeOf ex Is NotSupportedException
                     _fileMirrorFailures += 1
                 End Try
             Else
                 ' The second mirror is queued; a failure to queue is counted like a failed copy.
-                If Not VelratoOfflineSecondCopy.Enqueue(filePath, dest) Then
+                If Not SilaOfflineSecondCopy.Enqueue(filePath, dest) Then
                     _fileMirrorFailures += 1
                 End If
             End If
@@ -359,7 +359,7 @@ Public NotInheritable Class VelratoOfflineStore
             .FirstSeq = jo.Value(Of Long)("first_seq")}
         ' A missing first_seq reads as 0 and fails the FirstSeq < 1 test. Device key and
         ' provisioned time are not checked.
-        If Not VelratoOfflineSeal.IsValidDeviceCode(d.DeviceCode) OrElse String.IsNullOrEmpty(d.Machine) OrElse String.IsNullOrEmpty(d.SignPrivate) OrElse String.IsNullOrEmpty(d.SignPublic) OrElse String.IsNullOrEmpty(d.CompanyPublic) OrElse d.FirstSeq < 1 Then
+        If Not SilaOfflineSeal.IsValidDeviceCode(d.DeviceCode) OrElse String.IsNullOrEmpty(d.Machine) OrElse String.IsNullOrEmpty(d.SignPrivate) OrElse String.IsNullOrEmpty(d.SignPublic) OrElse String.IsNullOrEmpty(d.CompanyPublic) OrElse d.FirstSeq < 1 Then
             Throw New InvalidDataException("device")
         End If
         Return d
@@ -519,7 +519,7 @@ Public NotInheritable Class VelratoOfflineStore
         jo("reserved") = New JValue(reserved)
         jo("last_seq") = New JValue(_lastSeq)
         jo("last_seal") = New JValue(_lastSeal)
-        jo("last_utc") = New JValue(If(_lastUtc = Date.MinValue, String.Empty, VelratoOfflineSeal.FormatUtc(_lastUtc)))
+        jo("last_utc") = New JValue(If(_lastUtc = Date.MinValue, String.Empty, SilaOfflineSeal.FormatUtc(_lastUtc)))
         Return Seal(Encoding.UTF8.GetBytes(VelratoOfflineCanonicalJson.Write(jo)))
     End Function
 
@@ -603,7 +603,7 @@ Public NotInheritable Class VelratoOfflineStore
         Next
         seqs.Sort()
         Dim maxValid As Long = _device.FirstSeq - 1
-        Dim maxSeal As String = VelratoOfflineSeal.ZeroSeal
+        Dim maxSeal As String = SilaOfflineSeal.ZeroSeal
         Dim maxUtc As Date = Date.MinValue
         ' Walks down from the highest seq. Each doc that fails to load is moved to corrupt/ by
         ' TryLoadDoc, and the first one that loads becomes the chain tip. With no valid doc
@@ -704,7 +704,7 @@ Public NotInheritable Class VelratoOfflineStore
         payload("reason") = New JValue("reserved_without_entry")
         ' A marker carries a fresh random request id, user and branch 0, and a local date
         ' taken from its own stamp.
-        Dim entry As SilaOfflineEntry = VelratoOfflineSeal.Build(_device.DeviceCode, seq, "desktop.gap", Guid.NewGuid().ToString("D"), 0, 0, stamp, stamp.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture), VelratoOfflineCanonicalJson.Write(payload), "offline-store", _lastSeal, _device.SignPrivate)
+        Dim entry As SilaOfflineEntry = SilaOfflineSeal.Build(_device.DeviceCode, seq, "desktop.gap", Guid.NewGuid().ToString("D"), 0, 0, stamp, stamp.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture), VelratoOfflineCanonicalJson.Write(payload), "offline-store", _lastSeal, _device.SignPrivate)
         WriteAtomic(DocPath(seq), Seal(Encoding.UTF8.GetBytes(entry.ToJson())), True, "gap.doc.temp", "gap.doc.renamed")
         ' The tip moves as soon as the marker doc is durable. The state file written next can
         ' always be rebuilt from that doc.
@@ -718,7 +718,7 @@ Public NotInheritable Class VelratoOfflineStore
     ' When the clock has stepped back, the new stamp becomes last_utc + 1 s so stamps never
     ' go backwards along the chain.
     Private Function NextStamp(ByRef adjusted As Boolean) As Date
-        Dim stamp As Date = VelratoOfflineSeal.TruncateToSecond(_clock())
+        Dim stamp As Date = SilaOfflineSeal.TruncateToSecond(_clock())
         adjusted = False
         ' Stamps never go backwards along the chain. For example, with the last stamp at
         ' 10:00:05 and the clock reading 09:59:58, the stamp becomes 10:00:06 and adjusted is
@@ -744,7 +744,7 @@ Public NotInheritable Class VelratoOfflineStore
             Dim problem As String = String.Empty
             ' The entry must name the same seq and device as its file name, so a doc copied or
             ' renamed to another seq is rejected.
-            If VelratoOfflineSeal.TryParse(plain, e, problem) Then ok = e.Seq = expectedSeq AndAlso e.Device = _device.DeviceCode
+            If SilaOfflineSeal.TryParse(plain, e, problem) Then ok = e.Seq = expectedSeq AndAlso e.Device = _device.DeviceCode
         Catch ex As Exception When TypeOf ex Is VelratoOfflineCryptoException OrElse TypeOf ex Is DecoderFallbackException OrElse TypeOf ex Is ArgumentException
             ok = False
         End Try
@@ -796,7 +796,7 @@ Public NotInheritable Class VelratoOfflineStore
             entries.Add(se.Entry)
         Next
         ' Verification starts from ZeroSeal at FirstSeq. Gap markers keep the seqs contiguous.
-        Return VelratoOfflineSeal.VerifyChain(entries, VelratoOfflineSeal.ZeroSeal, _device.FirstSeq, _device.SignPublic)
+        Return SilaOfflineSeal.VerifyChain(entries, SilaOfflineSeal.ZeroSeal, _device.FirstSeq, _device.SignPublic)
     End Function
 
     ''' <summary>
@@ -807,7 +807,7 @@ Public NotInheritable Class VelratoOfflineStore
         SyncLock _gate
             If _disposed Then Throw New ObjectDisposedException("VelratoOfflineStore")
             If _device IsNot Nothing OrElse File.Exists(Path.Combine(_dir, "device.dat")) Then Throw New InvalidOperationException("The store is already provisioned.")
-            If String.IsNullOrEmpty(deviceKey) OrElse Not VelratoOfflineSeal.IsValidDeviceCode(deviceCode) OrElse signKeys Is Nothing OrElse String.IsNullOrEmpty(companyPublicKey) OrElse nextSeq < 1 Then Throw New ArgumentException("provision arguments")
+            If String.IsNullOrEmpty(deviceKey) OrElse Not SilaOfflineSeal.IsValidDeviceCode(deviceCode) OrElse signKeys Is Nothing OrElse String.IsNullOrEmpty(companyPublicKey) OrElse nextSeq < 1 Then Throw New ArgumentException("provision arguments")
             Dim probe As Byte() = Encoding.ASCII.GetBytes("probe")
             ' A sign-and-verify round trip proves the key pair belongs together before
             ' anything is written.
@@ -819,7 +819,7 @@ Public NotInheritable Class VelratoOfflineStore
                 .SignPublic = signKeys.PublicKey, _
                 .SignPrivate = signKeys.PrivateKey, _
                 .CompanyPublic = companyPublicKey, _
-                .ProvisionedUtc = VelratoOfflineSeal.FormatUtc(_clock()), _
+                .ProvisionedUtc = SilaOfflineSeal.FormatUtc(_clock()), _
                 .FirstSeq = nextSeq}
             Dim jo As New JObject()
             jo("v") = New JValue(1L)
@@ -841,7 +841,7 @@ Public NotInheritable Class VelratoOfflineStore
             ' capture 501, chained onto ZeroSeal.
             _lastSeq = nextSeq - 1
             _reserved = nextSeq - 1
-            _lastSeal = VelratoOfflineSeal.ZeroSeal
+            _lastSeal = SilaOfflineSeal.ZeroSeal
             _lastUtc = Date.MinValue
             WriteSeqFiles(_reserved, Nothing, Nothing, Nothing)
         End SyncLock
@@ -856,7 +856,7 @@ Public NotInheritable Class VelratoOfflineStore
     Public Function Capture(kind As String, payloadText As String, requestId As String, userNo As Integer, branchId As Integer, localDate As String, appVersion As String) As SilaOfflineCaptureResult
         ' Checked before the lock and before any file is touched. 2097152 bytes is 2 MiB of
         ' UTF-8, measured in encoded bytes, not characters.
-        If payloadText Is Nothing OrElse VelratoOfflineSeal.IsControlKind(kind) OrElse Encoding.UTF8.GetByteCount(payloadText) > 2097152 Then Throw New ArgumentException("capture arguments")
+        If payloadText Is Nothing OrElse SilaOfflineSeal.IsControlKind(kind) OrElse Encoding.UTF8.GetByteCount(payloadText) > 2097152 Then Throw New ArgumentException("capture arguments")
         SyncLock _gate
             Return CaptureCore(kind, Function(s As Long, t As Date) payloadText, requestId, userNo, branchId, localDate, appVersion, 0L)
         End SyncLock
@@ -867,7 +867,7 @@ Public NotInheritable Class VelratoOfflineStore
     ''' the lock, before the doc is sealed.
     ''' </summary>
     Public Function CaptureWith(kind As String, payloadFor As Func(Of Long, Date, String), requestId As String, userNo As Integer, branchId As Integer, localDate As String, appVersion As String) As SilaOfflineCaptureResult
-        If payloadFor Is Nothing OrElse VelratoOfflineSeal.IsControlKind(kind) Then Throw New ArgumentException("capture arguments")
+        If payloadFor Is Nothing OrElse SilaOfflineSeal.IsControlKind(kind) Then Throw New ArgumentException("capture arguments")
         Dim wrapped As Func(Of Long, Date, String) = Function(s As Long, t As Date) As String
                                                          Dim p As String = payloadFor(s, t)
                                                          ' This size check runs inside CaptureCore, after the
@@ -886,7 +886,7 @@ Public NotInheritable Class VelratoOfflineStore
     ' after the capture.
     Private Function CaptureCore(kind As String, payloadFor As Func(Of Long, Date, String), requestId As String, userNo As Integer, branchId As Integer, localDate As String, appVersion As String, voidTargetSeq As Long) As SilaOfflineCaptureResult
         Dim dev As DeviceData = EnsureUsable()
-        If Not VelratoOfflineSeal.IsValidKind(kind) OrElse Not VelratoOfflineSeal.IsValidRequestId(requestId) OrElse Not VelratoOfflineSeal.IsValidLocalDate(localDate) OrElse Not VelratoOfflineSeal.IsValidApp(appVersion) Then Throw New ArgumentException("capture arguments")
+        If Not SilaOfflineSeal.IsValidKind(kind) OrElse Not SilaOfflineSeal.IsValidRequestId(requestId) OrElse Not SilaOfflineSeal.IsValidLocalDate(localDate) OrElse Not SilaOfflineSeal.IsValidApp(appVersion) Then Throw New ArgumentException("capture arguments")
         ' A seq reserved by an earlier capture that failed before its doc was written is
         ' turned into a gap marker first, so the new entry chains onto a contiguous tip.
         If _reserved > _lastSeq Then FillGaps()
@@ -905,7 +905,7 @@ Public NotInheritable Class VelratoOfflineStore
         ' for the first entry. The payload function is called only here, after the seq and
         ' stamp are final. If it throws, the reserved seq is left without a doc and becomes a
         ' gap marker at the next capture.
-        Dim entry As SilaOfflineEntry = VelratoOfflineSeal.Build(dev.DeviceCode, seq, kind, requestId, userNo, branchId, stamp, localDate, payloadFor(seq, stamp), appVersion, _lastSeal, dev.SignPrivate)
+        Dim entry As SilaOfflineEntry = SilaOfflineSeal.Build(dev.DeviceCode, seq, kind, requestId, userNo, branchId, stamp, localDate, payloadFor(seq, stamp), appVersion, _lastSeal, dev.SignPrivate)
         ' newOnly: a doc file is created once and never replaced, so an existing doc at this
         ' seq makes the move fail instead of overwriting it.
         WriteAtomic(DocPath(seq), Seal(Encoding.UTF8.GetBytes(entry.ToJson())), True, "doc.temp", "doc.renamed")
@@ -948,7 +948,7 @@ Public NotInheritable Class VelratoOfflineStore
     Public Function CaptureVoid(targetSeq As Long, reasonText As String, userNo As Integer, branchId As Integer, localDate As String, appVersion As String) As SilaOfflineVoidResult
         SyncLock _gate
             EnsureUsable()
-            If Not VelratoOfflineSeal.IsValidLocalDate(localDate) OrElse Not VelratoOfflineSeal.IsValidApp(appVersion) Then Throw New ArgumentException("void arguments")
+            If Not SilaOfflineSeal.IsValidLocalDate(localDate) OrElse Not SilaOfflineSeal.IsValidApp(appVersion) Then Throw New ArgumentException("void arguments")
             Dim result As New SilaOfflineVoidResult()
             Dim reason As String = If(reasonText, String.Empty).Trim()
             ' The checks run in this order: empty after trimming, then longer than
@@ -973,7 +973,7 @@ Public NotInheritable Class VelratoOfflineStore
                 result.Status = VelratoOfflineVoidStatus.TargetNotFound
                 Return result
             End If
-            If VelratoOfflineSeal.IsControlKind(target.Entry.Kind) Then
+            If SilaOfflineSeal.IsControlKind(target.Entry.Kind) Then
                 result.Status = VelratoOfflineVoidStatus.TargetIsControl
                 Return result
             End If
@@ -1001,7 +1001,7 @@ Public NotInheritable Class VelratoOfflineStore
                                                Dim offline As JObject = New JObject()
                                                offline("ref") = New JValue(s.ToString(CultureInfo.InvariantCulture) & "-" & deviceCode)
                                                offline("device") = New JValue(deviceCode)
-                                               offline("captured_utc") = New JValue(VelratoOfflineSeal.FormatUtc(t))
+                                               offline("captured_utc") = New JValue(SilaOfflineSeal.FormatUtc(t))
                                                Dim jo As New JObject()
                                                jo("offline") = offline
                                                jo("target_ref") = New JValue(targetEntry.Ref)
@@ -1067,7 +1067,7 @@ Public NotInheritable Class VelratoOfflineStore
     ''' reference. The payload comes from payloadFor(newSeq, newStamp).
     ''' </summary>
     Public Function Replace(targetSeq As Long, kind As String, payloadFor As Func(Of Long, Date, String), userNo As Integer, branchId As Integer, localDate As String, appVersion As String) As SilaOfflineReplaceResult
-        If payloadFor Is Nothing OrElse VelratoOfflineSeal.IsControlKind(kind) Then Throw New ArgumentException("replace arguments")
+        If payloadFor Is Nothing OrElse SilaOfflineSeal.IsControlKind(kind) Then Throw New ArgumentException("replace arguments")
         Dim wrapped As Func(Of Long, Date, String) = Function(s As Long, t As Date) As String
                                                          Dim p As String = payloadFor(s, t)
                                                          If p Is Nothing OrElse Encoding.UTF8.GetByteCount(p) > 2097152 Then Throw New ArgumentException("replace payload")
@@ -1075,7 +1075,7 @@ Public NotInheritable Class VelratoOfflineStore
                                                      End Function
         SyncLock _gate
             EnsureUsable()
-            If Not VelratoOfflineSeal.IsValidLocalDate(localDate) OrElse Not VelratoOfflineSeal.IsValidApp(appVersion) Then Throw New ArgumentException("replace arguments")
+            If Not SilaOfflineSeal.IsValidLocalDate(localDate) OrElse Not SilaOfflineSeal.IsValidApp(appVersion) Then Throw New ArgumentException("replace arguments")
             ' A replacement left half-finished earlier is completed before this one starts, so
             ' only the newest record can be an unfinished replacement.
             HealIfNeeded()
@@ -1085,7 +1085,7 @@ Public NotInheritable Class VelratoOfflineStore
                 result.Status = VelratoOfflineReplaceStatus.TargetNotFound
                 Return result
             End If
-            If VelratoOfflineSeal.IsControlKind(target.Entry.Kind) Then
+            If SilaOfflineSeal.IsControlKind(target.Entry.Kind) Then
                 result.Status = VelratoOfflineReplaceStatus.TargetIsControl
                 Return result
             End If
@@ -1136,7 +1136,7 @@ Public NotInheritable Class VelratoOfflineStore
             Dim target As SilaOfflineStateInfo = states.FirstOrDefault(Function(x As SilaOfflineStateInfo) x.Seq = targetSeq)
             ' A target without a summary or of a control kind is never replaced, so there is
             ' nothing to search for.
-            If target Is Nothing OrElse Not target.HasSummary OrElse VelratoOfflineSeal.IsControlKind(target.Kind) Then Return Nothing
+            If target Is Nothing OrElse Not target.HasSummary OrElse SilaOfflineSeal.IsControlKind(target.Kind) Then Return Nothing
             Dim targetRequestId As String = ReplacementRequestId(target.RequestId, targetSeq)
             ' Only a later seq can be the replacement, and it is matched by exact request id.
             Return states.FirstOrDefault(Function(x As SilaOfflineStateInfo) x.Seq > targetSeq AndAlso x.RequestId = targetRequestId)
@@ -1215,13 +1215,13 @@ Public NotInheritable Class VelratoOfflineStore
             i -= 1
         End While
         ' A control entry at the top is not a replacement, so there is nothing to heal.
-        If newInfo Is Nothing OrElse VelratoOfflineSeal.IsControlKind(newInfo.Kind) Then Return False
+        If newInfo Is Nothing OrElse SilaOfflineSeal.IsControlKind(newInfo.Kind) Then Return False
         ' the new record's request id carries the original seq
         Dim oldSeq As Long = ReplacedSeqOf(newInfo.RequestId)
         ' The original has to be older than the new record and still have its doc.
         If oldSeq < _device.FirstSeq OrElse oldSeq >= i OrElse Not File.Exists(DocPath(oldSeq)) Then Return False
         Dim oldState As SilaOfflineStateInfo = ReadState(oldSeq)
-        If Not oldState.HasSummary OrElse VelratoOfflineSeal.IsControlKind(oldState.Kind) OrElse oldState.Voided Then Return False
+        If Not oldState.HasSummary OrElse SilaOfflineSeal.IsControlKind(oldState.Kind) OrElse oldState.Voided Then Return False
         ' This confirms that the new record really is the replacement of oldSeq. An ordinary
         ' random request id will not match the recomputed one.
         If Not String.Equals(ReplacementRequestId(oldState.RequestId, oldSeq), newInfo.RequestId, StringComparison.Ordinal) Then Return False
@@ -1327,7 +1327,7 @@ Public NotInheritable Class VelratoOfflineStore
         jo("official_no") = New JValue(info.OfficialNo)
         jo("attempts") = New JValue(CLng(info.Attempts))
         jo("mirror") = New JValue(info.MirrorWritten)
-        jo("updated_utc") = New JValue(VelratoOfflineSeal.FormatUtc(updated))
+        jo("updated_utc") = New JValue(SilaOfflineSeal.FormatUtc(updated))
         ' The summary fields are written only for states that carry one.
         If info.HasSummary Then
             jo("kind") = New JValue(info.Kind)
@@ -1335,7 +1335,7 @@ Public NotInheritable Class VelratoOfflineStore
             jo("device") = New JValue(info.Device)
             jo("user_no") = New JValue(CLng(info.UserNo))
             jo("branch_id") = New JValue(CLng(info.BranchId))
-            jo("captured_utc") = New JValue(VelratoOfflineSeal.FormatUtc(info.CapturedUtc))
+            jo("captured_utc") = New JValue(SilaOfflineSeal.FormatUtc(info.CapturedUtc))
             jo("local_date") = New JValue(info.LocalDate)
             jo("request_id") = New JValue(info.RequestId)
             jo("voided") = New JValue(info.Voided)
@@ -1368,7 +1368,7 @@ Public NotInheritable Class VelratoOfflineStore
         Dim info As New SilaOfflineStateInfo() With {.Seq = seq, .State = jo.Value(Of String)("state"), .ResultCode = jo.Value(Of String)("result_code"), .OfficialNo = jo.Value(Of String)("official_no"), .Attempts = CInt(jo.Value(Of Long)("attempts")), .MirrorWritten = jo.Value(Of Boolean)("mirror"), .UpdatedUtc = ParseTime(jo.Value(Of String)("updated_utc"))}
         ' The status has to be a known state, and result_code and official_no have to be
         ' present, even if empty. A missing key reads as Nothing and is rejected.
-        If Not VelratoOfflineStates.IsValid(info.State) OrElse info.ResultCode Is Nothing OrElse info.OfficialNo Is Nothing Then Throw New InvalidDataException("state")
+        If Not SilaOfflineStates.IsValid(info.State) OrElse info.ResultCode Is Nothing OrElse info.OfficialNo Is Nothing Then Throw New InvalidDataException("state")
         ' The presence of "kind" decides whether the file carries a summary. Once it does,
         ' kind, ref and request_id are required.
         If jo("kind") IsNot Nothing Then
@@ -1593,7 +1593,7 @@ Public NotInheritable Class VelratoOfflineStore
             ' The result code allows 0 to 64 letters, digits, underscores, dots and hyphens.
             ' The official number allows up to 100 characters with no control characters.
             ' Nothing counts as empty.
-            If Not VelratoOfflineStates.IsValid(state) OrElse attempts < 0 OrElse Not SafeText.IsMatch(If(resultCode, String.Empty)) OrElse Not OfficialNoText.IsMatch(If(officialNo, String.Empty)) Then Throw New ArgumentException("state arguments")
+            If Not SilaOfflineStates.IsValid(state) OrElse attempts < 0 OrElse Not SafeText.IsMatch(If(resultCode, String.Empty)) OrElse Not OfficialNoText.IsMatch(If(officialNo, String.Empty)) Then Throw New ArgumentException("state arguments")
             If Not File.Exists(DocPath(seq)) Then Throw New ArgumentException("no such entry")
             ' ReadState keeps the summary and void mark, so only the four status fields
             ' change.
@@ -1784,7 +1784,7 @@ Public NotInheritable Class VelratoOfflineStore
             Dim jo As JObject = LoadObject(StrictUtf8.GetString(plain))
             Dim arr As JArray = TryCast(jo("entries"), JArray)
             Dim dev As String = jo.Value(Of String)("device")
-            If arr Is Nothing OrElse jo.Value(Of Long)("v") <> 1 OrElse Not VelratoOfflineSeal.IsValidDeviceCode(dev) Then
+            If arr Is Nothing OrElse jo.Value(Of Long)("v") <> 1 OrElse Not SilaOfflineSeal.IsValidDeviceCode(dev) Then
                 result.Status = VelratoOfflineEnvelopeStatus.BadEntry
                 Return result
             End If
@@ -1793,7 +1793,7 @@ Public NotInheritable Class VelratoOfflineStore
             For Each tok As JToken In arr
                 Dim e As SilaOfflineEntry = Nothing
                 Dim problem As String = String.Empty
-                If Not VelratoOfflineSeal.TryParse(VelratoOfflineCanonicalJson.Write(tok), e, problem) OrElse e.Device <> dev OrElse Not VelratoOfflineSeal.VerifyEntry(e, devicePublicKey).Ok Then
+                If Not SilaOfflineSeal.TryParse(VelratoOfflineCanonicalJson.Write(tok), e, problem) OrElse e.Device <> dev OrElse Not SilaOfflineSeal.VerifyEntry(e, devicePublicKey).Ok Then
                     result.Entries.Clear()
                     result.Status = VelratoOfflineEnvelopeStatus.BadEntry
                     Return result

@@ -39,11 +39,11 @@ Public NotInheritable Class VelratoOfflineSync
         ' Only SqlException, InvalidOperationException and UnauthorizedAccessException become
         ' "failed:<type>"; any other exception reaches the caller.
         Try
-            If Not VelratoWebAvailability.IsAvailable Then Return "unavailable"
+            If Not SilaWebAvailability.IsAvailable Then Return "unavailable"
 
             ' Availability and headless are checked before IsEnabled, which is the first step that
             ' opens a connection.
-            If VelratoHeadlessCompanyHost.IsHeadless Then Return "headless"
+            If SilaHeadlessCompanyHost.IsHeadless Then Return "headless"
             If Not IsEnabled(connectionString) Then Return "off"
 
             Dim repo As New SilaWebRepository(connectionString, actor)
@@ -53,9 +53,9 @@ Public NotInheritable Class VelratoOfflineSync
                 repo.Install(Nothing)
                 Return "installed"
             End If
-            If Not VelratoWebContractUpkeep.NeedsUpdate(True, repo.InstalledContractHash(),
-                                                     VelratoWebContractUpkeep.EmbeddedHash) Then Return "current"
-            If Not VelratoWebContractUpkeep.MayApplyHere(isCloud, False, repo.CanAdminister(), False, True) Then Return "outdated"
+            If Not SilaWebContractUpkeep.NeedsUpdate(True, repo.InstalledContractHash(),
+                                                     SilaWebContractUpkeep.EmbeddedHash) Then Return "current"
+            If Not SilaWebContractUpkeep.MayApplyHere(isCloud, False, repo.CanAdminister(), False, True) Then Return "outdated"
             repo.ApplyContractUpdate()
             Return "applied"
         Catch ex As SqlException

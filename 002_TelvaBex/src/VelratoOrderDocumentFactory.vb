@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.Globalization
 Imports System.Text.RegularExpressions
-Imports TelvaBex.VelratoOrderWorkflowSql
+Imports TelvaBex.SilaOrderWorkflowSql
 
 ''' <summary>
 ''' مصنع المستندات التابعة لأمر:
@@ -40,7 +40,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
                                        ByVal bookType As Integer, ByVal userNo As Long,
                                        Optional ByVal stopStock As Boolean? = Nothing,
                                        Optional ByVal sheetCondition As String = "") As List(Of VelratoOrderTargetBook)
-        VelratoOrderWorkflowSql.RequireOpen(connection, transaction)
+        SilaOrderWorkflowSql.RequireOpen(connection, transaction)
         Dim books As New List(Of VelratoOrderTargetBook)()
         If bookType <= 0 Then Return books
         ' Without the OrderWorkflow column no book belongs to the workflow. The list is returned
@@ -66,7 +66,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         End If
         sql &= If(orderKey = "0", " ORDER BY SheetID", " ORDER BY " & orderKey & ", SheetID")
 
-        For Each row As DataRow In VelratoOrderWorkflowSql.Query(connection, transaction, sql, "@t", bookType, "@u", userNo).Rows
+        For Each row As DataRow In SilaOrderWorkflowSql.Query(connection, transaction, sql, "@t", bookType, "@u", userNo).Rows
             Dim book As New VelratoOrderTargetBook() With {
                 .SheetID = ToLong(row("SheetID")),
                 .SheetName = Convert.ToString(row("SheetName"), CultureInfo.InvariantCulture).Trim(),
@@ -82,7 +82,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
     ''' <summary>هل يحتاج دفتر فاتورة الأمر إلى إيقاف التأثير المخزني؟ نعم إذا كان أساس الفوترة الفعلي «كميات مستلَمة»،
     ''' إذ يحرك إذن الاستلام المخزون.</summary>
     Public Shared Function BillBookNeedsStopStock(ByVal basis As SilaOrderBillBasis, ByVal policy As VelratoOrderBillingPolicy) As Boolean
-        Return VelratoOrderFulfilmentService.EffectiveBasis(policy, basis) = SilaOrderBillBasis.Received
+        Return SilaOrderFulfilmentService.EffectiveBasis(policy, basis) = SilaOrderBillBasis.Received
     End Function
 
     ''' <summary>إن كان الأمر يعمل بالأذون فإن فاتوراته تُنشأ في دفتر موقوف التأثير المخزني مهما كان أساس الفوترة.</summary>
@@ -152,11 +152,11 @@ Public NotInheritable Class VelratoOrderDocumentFactory
                                             Optional ByVal canExecute As Func(Of String, Boolean) = Nothing) As VelratoOrderCreateResult
         ' An open transaction is required. Refusals return a message, but the two thrown errors
         ' come after inserts, and undoing those is left to the caller's transaction.
-        VelratoOrderWorkflowSql.RequireTransaction(connection, transaction)
+        SilaOrderWorkflowSql.RequireTransaction(connection, transaction)
         If request Is Nothing Then Throw New ArgumentNullException(NameOf(request))
 
         Dim result As New VelratoOrderCreateResult()
-        Dim blocked As String = VelratoOrderFulfilmentService.CanCreateFrom(connection, transaction, request.SourceDocType,
+        Dim blocked As String = SilaOrderFulfilmentService.CanCreateFrom(connection, transaction, request.SourceDocType,
                                                                          request.SourceFatoraID, request.Kind)
         If blocked <> String.Empty Then
             result.Message = blocked
@@ -164,12 +164,12 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         End If
 
         ' The source is locked before its remaining quantities are read and consumed below.
-        VelratoOrderWorkflowSql.LockDocument(connection, transaction, request.SourceDocType, request.SourceFatoraID)
+        SilaOrderWorkflowSql.LockDocument(connection, transaction, request.SourceDocType, request.SourceFatoraID)
         Dim sourceBook As SilaOrderWorkflowBook = VelratoOrderWorkflowSettings.ReadBook(connection, transaction, request.SourceDocType)
 
         Dim expectedBookType As Integer = TargetBookType(sourceBook.BookType, request.Kind)
         ' UPDLOCK with HOLDLOCK keeps the target sheet row locked until the transaction ends.
-        Dim targetSheet As DataTable = VelratoOrderWorkflowSql.Query(connection, transaction,
+        Dim targetSheet As DataTable = SilaOrderWorkflowSql.Query(connection, transaction,
             "SELECT SheetID,ISNULL(SheetName,N'') AS SheetName,CONVERT(int,DocumentType) AS BookType," &
             "ISNULL(TblNoName,N'') AS TblNoName,CONVERT(int,ISNULL(StopFatoraHaraka,0)) AS StopStock " &
             "FROM dbo.TblSheet WITH(UPDLOCK,HOLDLOCK) WHERE SheetID=@s AND ISNULL(Del,0)<>1",
@@ -252,16 +252,16 @@ Public NotInheritable Class VelratoOrderDocumentFactory
             End If
             ' The work-order header is ensured before any line is built. A result of 0 or less
             ' means no manufactured items remain.
-            productionRunId = VelratoOrderWorkOrderService.EnsureForOrder(connection, transaction,
+            productionRunId = SilaOrderWorkOrderService.EnsureForOrder(connection, transaction,
                                                                       request.SourceDocType, request.SourceFatoraID, actor)
             If productionRunId <= 0 Then
                 result.Message = "لا توجد أصناف إنتاج (أصناف مصنَّعة) متبقية في هذا الأمر."
                 Return result
             End If
-            productionStoreId = VelratoOrderWorkOrderService.ProductionStoreOf(connection, transaction, request.TargetSheetID)
+            productionStoreId = SilaOrderWorkOrderService.ProductionStoreOf(connection, transaction, request.TargetSheetID)
             ' A store passed in the request overrides the production book's store.
             If request.StoreID > 0 Then productionStoreId = request.StoreID
-            If VelratoOrderWorkOrderService.CreditTreeOf(connection, transaction) <= 0 Then
+            If SilaOrderWorkOrderService.CreditTreeOf(connection, transaction) <= 0 Then
                 result.Message = "حدّد «الحساب المقابل لاستلام الإنتاج» في «إعدادات النظام» أو حساب «تحت التشغيل» في الحسابات الثابتة أولًا."
                 Return result
             End If
@@ -280,7 +280,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
             End If
         End If
 
-        Dim remaining As List(Of VelratoOrderRemainingLine) = VelratoOrderFulfilmentService.RemainingLinesForTarget(
+        Dim remaining As List(Of VelratoOrderRemainingLine) = SilaOrderFulfilmentService.RemainingLinesForTarget(
             connection, transaction, request.SourceDocType, request.SourceFatoraID, request.Kind, request.Basis)
         ' In per-line mode, lines missing from the dictionary are dropped even if they still have
         ' a remainder.
@@ -292,7 +292,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         End If
         ' إن لم يبق شيء وطلب المستخدم التجاوز: تُستعمل سطور الأمر نفسها لإذن إضافي.
         If remaining.Count = 0 AndAlso request.BeyondRemaining AndAlso request.Kind = SilaDocumentLinkKind.Fulfil AndAlso request.LineQuantities Is Nothing Then
-            remaining = VelratoOrderFulfilmentService.OrderedLinesForExtra(connection, transaction, request.SourceDocType, request.SourceFatoraID)
+            remaining = SilaOrderFulfilmentService.OrderedLinesForExtra(connection, transaction, request.SourceDocType, request.SourceFatoraID)
         End If
         If remaining.Count = 0 Then
             result.Message = "لا توجد كميات متبقية في هذا المستند."
@@ -301,7 +301,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
 
         ' Several TblFatora rows can share a document key. The one with the lowest IDNumber
         ' supplies the header values.
-        Dim sourceMaster As DataTable = VelratoOrderWorkflowSql.Query(connection, transaction,
+        Dim sourceMaster As DataTable = SilaOrderWorkflowSql.Query(connection, transaction,
             "SELECT TOP(1) * FROM dbo.TblFatora WHERE DocumentType=@d AND FatoraID=@f AND ISNULL(Del,0)<>1 ORDER BY IDNumber",
             "@d", request.SourceDocType, "@f", request.SourceFatoraID)
         If sourceMaster.Rows.Count = 0 Then
@@ -313,7 +313,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         ' The IN list holds only invariant-formatted longs. remaining is non-empty here, so the
         ' list is never empty.
         Dim lineIds As String = String.Join(",", remaining.Select(Function(item) item.Line.LineID.ToString(CultureInfo.InvariantCulture)))
-        Dim sourceLines As DataTable = VelratoOrderWorkflowSql.Query(connection, transaction,
+        Dim sourceLines As DataTable = SilaOrderWorkflowSql.Query(connection, transaction,
             "SELECT * FROM dbo.TblFatoraHaraka WHERE DocumentType=@d AND FatoraID=@f AND IDNumber IN (" & lineIds & ")",
             "@d", request.SourceDocType, "@f", request.SourceFatoraID)
         ' ToDictionary throws if two line rows share an IDNumber.
@@ -326,7 +326,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         Dim lineColumns As HashSet(Of String) = TableColumns(connection, transaction, "TblFatoraHaraka")
 
         ' حجز الترقيم في الدفتر الهدف تسلسليًا.
-        VelratoOrderWorkflowSql.Execute(connection, transaction,
+        SilaOrderWorkflowSql.Execute(connection, transaction,
             "DECLARE @r int; EXEC @r=sys.sp_getapplock @Resource=@res,@LockMode='Exclusive',@LockOwner='Transaction',@LockTimeout=20000; " &
             "IF @r<0 THROW 51132,'ORDER_DOCUMENT_NUMBER_BUSY',1;",
             "@res", "Velrato:WebDocNo:" & request.TargetSheetID.ToString(CultureInfo.InvariantCulture))
@@ -352,7 +352,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         If request.Kind = SilaDocumentLinkKind.Produce Then
             ' Production is valued in base currency at rate 1, whatever the order's currency.
             documentCurrencyRate = 1D
-            baseCurrencyId = VelratoAccountTransactionService.BaseCurrencyId(connection, transaction)
+            baseCurrencyId = SilaAccountTransactionService.BaseCurrencyId(connection, transaction)
         End If
         Dim now As Date = Date.Now
         Dim sourceSheetName As String = Convert.ToString(
@@ -379,10 +379,10 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         ' Invoice of book type 1 on the effective Received basis. Each order line's cost is the
         ' quantity-weighted ItemCost of its LinkKind 1 lines in approved, live documents of book
         ' type 15. Example: 4 at 10 and 6 at 15 give (40 + 90) / 10 = 13.
-        If request.Kind = SilaDocumentLinkKind.Bill AndAlso targetBook = 1 AndAlso VelratoOrderFulfilmentService.EffectiveBasis(sourceBook.BillingPolicy, request.Basis) = SilaOrderBillBasis.Received Then
+        If request.Kind = SilaDocumentLinkKind.Bill AndAlso targetBook = 1 AndAlso SilaOrderFulfilmentService.EffectiveBasis(sourceBook.BillingPolicy, request.Basis) = SilaOrderBillBasis.Received Then
             ' فاتورة الكميات المستلَمة: تكلفة كل سطر هي المتوسط المرجح بالكمية من أذون الاستلام المعتمدة.
             Dim originClause As String = If(TableColumns(connection, transaction, "TblDocumentLink").Contains("Origin"), " AND ISNULL(k.Origin,0)=0", "")
-            For Each costRow As DataRow In VelratoOrderWorkflowSql.Query(connection, transaction,
+            For Each costRow As DataRow In SilaOrderWorkflowSql.Query(connection, transaction,
                 "SELECT k.SourceLineID AS LineID,CASE WHEN SUM(k.Qty)>0 THEN SUM(ISNULL(ph.ItemCost,0)*k.Qty)/SUM(k.Qty) ELSE 0 END AS WeightedCost " &
                 "FROM dbo.TblDocumentLink k " &
                 "JOIN dbo.TblFatora pf ON pf.DocumentType=k.TargetDocType AND pf.FatoraID=k.TargetFatoraID AND ISNULL(pf.DocumentWait,0)<>1 AND ISNULL(pf.Del,0)<>1 " &
@@ -463,7 +463,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
             Next
             If priceMatched Then
                 ' السعر المحدد في المستند الداخل يصبح تكلفة الوحدة الأساسية.
-                If isIn AndAlso price >= 0D Then newLine("ItemCost") = VelratoItemCostService.ConvertToBaseUnitCost(price, documentCurrencyRate, factor)
+                If isIn AndAlso price >= 0D Then newLine("ItemCost") = SilaItemCostService.ConvertToBaseUnitCost(price, documentCurrencyRate, factor)
             End If
             ' تكلفة أذون الاستلام المعتمدة أولى، وإلا فتكلفة الصنف الحالية.
             If costByLine.Count > 0 Then
@@ -574,7 +574,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         master("SaveTime") = now.ToString("HH:mm:ss", CultureInfo.InvariantCulture)
         If request.Kind = SilaDocumentLinkKind.Produce Then
             ' استلام الإنتاج على الحساب المقابل المحدد في الإعدادات وبعملة الأساس.
-            master("TreeID") = VelratoOrderWorkOrderService.CreditTreeOf(connection, transaction)
+            master("TreeID") = SilaOrderWorkOrderService.CreditTreeOf(connection, transaction)
             master("GarmetraAmalID") = productionRunId
             If productionStoreId > 0 Then master("StoreID") = productionStoreId
             master("EstelamType") = If(request.EstelamType.HasValue, request.EstelamType.Value, 0)
@@ -612,8 +612,8 @@ Public NotInheritable Class VelratoOrderDocumentFactory
 
         ' Any outcome other than Recorded throws. The header and lines already inserted are then
         ' undone only by the caller's transaction.
-        Dim linkResult As SilaDocumentLinkResult = VelratoDocumentLinkService.RecordLinks(connection, transaction, links, actor, canExecute)
-        If linkResult.Outcome <> VelratoDocumentLinkOutcome.Recorded Then Throw New InvalidOperationException(
+        Dim linkResult As SilaDocumentLinkResult = SilaDocumentLinkService.RecordLinks(connection, transaction, links, actor, canExecute)
+        If linkResult.Outcome <> SilaDocumentLinkOutcome.Recorded Then Throw New InvalidOperationException(
             If(linkResult.Message = String.Empty, "تعذر ربط المستند بالأمر.", linkResult.Message))
 
         WriteHistory(connection, transaction, request.TargetSheetID, targetFatoraId, actor, "إنشاء من أمر",
@@ -633,7 +633,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
     ''' </summary>
     Public Shared Function EnsurePendingPermit(ByVal connection As SqlConnection, ByVal transaction As SqlTransaction,
                                                ByVal orderDocType As Long, ByVal orderFatoraId As Long, ByVal actor As Long) As VelratoOrderCreateResult
-        VelratoOrderWorkflowSql.RequireTransaction(connection, transaction)
+        SilaOrderWorkflowSql.RequireTransaction(connection, transaction)
         Dim result As New VelratoOrderCreateResult()
         Dim settings As SilaOrderWorkflowSettingsSnapshot = VelratoOrderWorkflowSettings.Read(connection, transaction)
         ' Both the workflow and AutoPermit must be enabled. Otherwise an empty result is returned
@@ -645,7 +645,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
             Return result
         End If
 
-        Dim header As DataRow = VelratoDocumentLinkService.ReadHeader(connection, transaction, orderDocType, orderFatoraId)
+        Dim header As DataRow = SilaDocumentLinkService.ReadHeader(connection, transaction, orderDocType, orderFatoraId)
         ' Only orders with OrderState 1 get a permit.
         If header Is Nothing OrElse ToInt(header("OrderState")) <> 1 Then
             Return result
@@ -663,21 +663,21 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         If permitBook = 0 Then Return result
 
         ' عدم وجود بقايا متبقية في الأمر يكفي لعدم إنشاء إذن تلقائي فارغ.
-        If VelratoOrderFulfilmentService.RemainingLinesForTarget(connection, transaction, orderDocType, orderFatoraId,
+        If SilaOrderFulfilmentService.RemainingLinesForTarget(connection, transaction, orderDocType, orderFatoraId,
                                                               SilaDocumentLinkKind.Fulfil, SilaOrderBillBasis.Auto).Count = 0 Then
             Return result
         End If
 
         ' الإذن الآلي يُنشأ في دفتر من دفاتر الدورة فقط.
         Dim permitBooks As List(Of VelratoOrderTargetBook) = TargetBooks(connection, transaction, permitBook, 0, Nothing, "")
-        Dim permitBookName As String = VelratoDocumentTypeNames.ChainCaption(permitBook)
+        Dim permitBookName As String = SilaDocumentTypeNames.ChainCaption(permitBook)
         If permitBooks.Count = 0 Then
             result.Message = "لا يوجد دفتر " & permitBookName & " داخل الدورة لهذا الفرع؛ لم يُنشأ إذن تلقائي."
             Return result
         End If
 
         ' يُفضَّل دفتر فرع الأمر، وإلا فأول دفتر بلا فرع.
-        Dim sourceBranch As Long = ToLong(VelratoOrderWorkflowSql.Scalar(connection, transaction,
+        Dim sourceBranch As Long = ToLong(SilaOrderWorkflowSql.Scalar(connection, transaction,
             "IF COL_LENGTH(N'dbo.TblFatora',N'BranchID') IS NULL SELECT CONVERT(bigint,0) AS Branch ELSE " &
             "EXEC sys.sp_executesql N'SELECT ISNULL((SELECT TOP(1) CONVERT(bigint,ISNULL(BranchID,0)) FROM dbo.TblFatora " &
             "WHERE DocumentType=@d AND FatoraID=@f AND ISNULL(Del,0)<>1 ORDER BY IDNumber),0) AS Branch'," &
@@ -720,20 +720,20 @@ Public NotInheritable Class VelratoOrderDocumentFactory
                                              ByVal targetDocType As Long, ByVal targetFatoraId As Long,
                                              ByVal actor As Long,
                                              Optional ByVal canExecute As Func(Of String, Boolean) = Nothing) As SilaDocumentLinkResult
-        VelratoOrderWorkflowSql.RequireTransaction(connection, transaction)
+        SilaOrderWorkflowSql.RequireTransaction(connection, transaction)
 
-        Dim result As New SilaDocumentLinkResult() With {.Outcome = VelratoDocumentLinkOutcome.NothingToRecord}
+        Dim result As New SilaDocumentLinkResult() With {.Outcome = SilaDocumentLinkOutcome.NothingToRecord}
         If Not VelratoOrderWorkflowSettings.IsActiveFor(connection, transaction, targetDocType) Then
-            result.Outcome = VelratoDocumentLinkOutcome.WorkflowOff
+            result.Outcome = SilaDocumentLinkOutcome.WorkflowOff
             Return result
         End If
 
         ' A target with no links is left alone, so its lines are never linked here.
-        Dim existing As List(Of SilaDocumentLink) = VelratoDocumentLinkService.LinksOfTarget(connection, transaction, targetDocType, targetFatoraId, False)
+        Dim existing As List(Of SilaDocumentLink) = SilaDocumentLinkService.LinksOfTarget(connection, transaction, targetDocType, targetFatoraId, False)
         If existing.Count = 0 Then Return result
-        Dim targetLines As Dictionary(Of Long, TargetLine) = VelratoOrderWorkflowSql.Query(connection, transaction,
+        Dim targetLines As Dictionary(Of Long, TargetLine) = SilaOrderWorkflowSql.Query(connection, transaction,
             "SELECT IDNumber,ISNULL(h.ItemID,0) AS ItemID,ISNULL(h.ItemName,N'') AS ItemName," &
-            VelratoOrderFulfilmentService.BaseQtySql("h") & " AS BaseQty FROM dbo.TblFatoraHaraka h " &
+            SilaOrderFulfilmentService.BaseQtySql("h") & " AS BaseQty FROM dbo.TblFatoraHaraka h " &
             "WHERE h.DocumentType=@d AND h.FatoraID=@f",
             "@d", targetDocType, "@f", targetFatoraId).Rows.Cast(Of DataRow)().ToDictionary(
                 Function(row) ToLong(row("IDNumber")),
@@ -779,7 +779,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
             ' Any item that no source order contains refuses the whole resync before any link is
             ' touched.
             If result.Problems.Count > 0 Then
-                result.Outcome = VelratoDocumentLinkOutcome.Refused
+                result.Outcome = SilaDocumentLinkOutcome.Refused
                 Return result
             End If
             added = wanted.Count > countBefore
@@ -791,9 +791,9 @@ Public NotInheritable Class VelratoOrderDocumentFactory
                                                                 old.TargetLineID = item.TargetLineID AndAlso
                                                                 old.Kind = item.Kind AndAlso old.Qty = item.Qty)) Then
             For Each sourceGroup In existing.Select(Function(item) New SilaDocumentKey(item.SourceDocType, item.SourceFatoraID)).Distinct()
-                VelratoOrderStateService.Recalculate(connection, transaction, sourceGroup.DocType, sourceGroup.FatoraID)
+                SilaOrderStateService.Recalculate(connection, transaction, sourceGroup.DocType, sourceGroup.FatoraID)
             Next
-            result.Outcome = VelratoDocumentLinkOutcome.Recorded
+            result.Outcome = SilaDocumentLinkOutcome.Recorded
             Return result
         End If
 
@@ -803,7 +803,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
             ' الإذن لا يبقى بلا أصناف مرتبطة.
             Dim targetBook As Integer = VelratoOrderWorkflowSettings.ReadBook(connection, transaction, targetDocType).BookType
             If targetBook = 15 OrElse targetBook = 16 Then
-                result.Outcome = VelratoDocumentLinkOutcome.Refused
+                result.Outcome = SilaDocumentLinkOutcome.Refused
                 result.Problems.Add("الإذن بلا أصناف؛ نزّل أصناف الأمر أو احذف الإذن.")
                 Return result
             End If
@@ -812,14 +812,14 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         ' The savepoint is set before the old links are removed. If RecordLinks does not record,
         ' rolling back to it restores the previous links while the outer transaction stays open.
         transaction.Save("OrderWfResync")
-        VelratoDocumentLinkService.RemoveLinksOfTarget(connection, transaction, targetDocType, targetFatoraId, actor)
+        SilaDocumentLinkService.RemoveLinksOfTarget(connection, transaction, targetDocType, targetFatoraId, actor)
         If wanted.Count = 0 Then
-            result.Outcome = VelratoDocumentLinkOutcome.Removed
+            result.Outcome = SilaDocumentLinkOutcome.Removed
             Return result
         End If
-        Dim linkResult As SilaDocumentLinkResult = VelratoDocumentLinkService.RecordLinks(connection, transaction, wanted, actor, canExecute)
+        Dim linkResult As SilaDocumentLinkResult = SilaDocumentLinkService.RecordLinks(connection, transaction, wanted, actor, canExecute)
         ' Failure returns RecordLinks' own result, after restoring the old links.
-        If linkResult.Outcome <> VelratoDocumentLinkOutcome.Recorded Then transaction.Rollback("OrderWfResync")
+        If linkResult.Outcome <> SilaDocumentLinkOutcome.Recorded Then transaction.Rollback("OrderWfResync")
         Return linkResult
     End Function
 
@@ -830,34 +830,34 @@ Public NotInheritable Class VelratoOrderDocumentFactory
     Public Shared Sub AfterTargetStateChanged(ByVal connection As SqlConnection, ByVal transaction As SqlTransaction,
                                               ByVal targetDocType As Long, ByVal targetFatoraId As Long,
                                               ByVal actor As Long)
-        VelratoOrderWorkflowSql.RequireTransaction(connection, transaction)
-        If Not VelratoDocumentLinkService.SchemaReady(connection, transaction) Then Return
+        SilaOrderWorkflowSql.RequireTransaction(connection, transaction)
+        If Not SilaDocumentLinkService.SchemaReady(connection, transaction) Then Return
 
         ' المستند الهدف محذوف: تُحذف روابطه.
         If ToInt(Scalar(connection, transaction,
             "SELECT CASE WHEN EXISTS(SELECT 1 FROM dbo.TblFatora WHERE DocumentType=@d AND FatoraID=@f AND ISNULL(Del,0)<>1) THEN 0 ELSE 1 END",
             "@d", targetDocType, "@f", targetFatoraId)) = 1 Then
-            VelratoDocumentLinkService.RemoveLinksOfTarget(connection, transaction, targetDocType, targetFatoraId, actor)
+            SilaDocumentLinkService.RemoveLinksOfTarget(connection, transaction, targetDocType, targetFatoraId, actor)
             Return
         End If
 
         ' Sources are locked in a fixed DocType, then FatoraID order, so concurrent callers take
         ' the locks in the same sequence.
-        For Each source As SilaDocumentKey In VelratoDocumentLinkService.LinksOfTarget(
+        For Each source As SilaDocumentKey In SilaDocumentLinkService.LinksOfTarget(
             connection, transaction, targetDocType, targetFatoraId, False).
             Select(Function(item) New SilaDocumentKey(item.SourceDocType, item.SourceFatoraID)).
             Distinct().OrderBy(Function(item) item.DocType).ThenBy(Function(item) item.FatoraID)
-            VelratoOrderWorkflowSql.LockDocument(connection, transaction, source.DocType, source.FatoraID)
-            VelratoOrderStateService.Recalculate(connection, transaction, source.DocType, source.FatoraID)
+            SilaOrderWorkflowSql.LockDocument(connection, transaction, source.DocType, source.FatoraID)
+            SilaOrderStateService.Recalculate(connection, transaction, source.DocType, source.FatoraID)
         Next
 
         ' حالات أوامر العمل للمصادر المرتبطة بروابط إنتاج.
-        For Each source As SilaDocumentKey In VelratoDocumentLinkService.LinksOfTarget(
+        For Each source As SilaDocumentKey In SilaDocumentLinkService.LinksOfTarget(
             connection, transaction, targetDocType, targetFatoraId, False).
             Where(Function(item) item.Kind = SilaDocumentLinkKind.Produce).
             Select(Function(item) New SilaDocumentKey(item.SourceDocType, item.SourceFatoraID)).
             Distinct().OrderBy(Function(item) item.DocType).ThenBy(Function(item) item.FatoraID)
-            VelratoOrderWorkOrderService.SyncState(connection, transaction, source.DocType, source.FatoraID, actor)
+            SilaOrderWorkOrderService.SyncState(connection, transaction, source.DocType, source.FatoraID, actor)
         Next
 
         ' اعتماد إذن: يُنشأ الإذن المعلق التالي لكل أمر مصدر.
@@ -868,14 +868,14 @@ Public NotInheritable Class VelratoOrderDocumentFactory
             If ToInt(Scalar(connection, transaction,
                "SELECT CASE WHEN EXISTS(SELECT 1 FROM dbo.TblFatora WHERE DocumentType=@d AND FatoraID=@f AND ISNULL(Del,0)<>1 AND ISNULL(DocumentWait,0)<>1) THEN 1 ELSE 0 END",
                "@d", targetDocType, "@f", targetFatoraId)) = 1 Then
-                For Each sourceGroup As SilaDocumentKey In VelratoDocumentLinkService.LinksOfTarget(
+                For Each sourceGroup As SilaDocumentKey In SilaDocumentLinkService.LinksOfTarget(
                     connection, transaction, targetDocType, targetFatoraId, False).
                     Select(Function(item) New SilaDocumentKey(item.SourceDocType, item.SourceFatoraID)).
                     Distinct().OrderBy(Function(item) item.DocType).ThenBy(Function(item) item.FatoraID)
                     ' Each source gets its own savepoint. A permit that is not created, or that
                     ' throws, rolls back only that source's attempt. The exception is swallowed so
                     ' the approval itself still stands.
-                    VelratoOrderWorkflowSql.LockDocument(connection, transaction, sourceGroup.DocType, sourceGroup.FatoraID)
+                    SilaOrderWorkflowSql.LockDocument(connection, transaction, sourceGroup.DocType, sourceGroup.FatoraID)
                     Try
                         transaction.Save("OrderAutoPermit")
                         If Not EnsurePendingPermit(connection, transaction, sourceGroup.DocType, sourceGroup.FatoraID, actor).Created Then
@@ -929,7 +929,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
                                            ByVal unlinked As List(Of KeyValuePair(Of Long, TargetLine)),
                                            ByVal targetDocType As Long, ByVal targetFatoraId As Long,
                                            ByVal wanted As List(Of SilaDocumentLink), ByVal problems As List(Of String))
-        VelratoOrderWorkflowSql.RequireTransaction(connection, transaction)
+        SilaOrderWorkflowSql.RequireTransaction(connection, transaction)
         Dim sources As List(Of SilaDocumentKey) = existing.Select(Function(item) New SilaDocumentKey(item.SourceDocType, item.SourceFatoraID)).Distinct().ToList()
         Dim linksBySource As New Dictionary(Of SilaDocumentKey, List(Of SilaDocumentLink))()
         For Each link As SilaDocumentLink In existing
@@ -953,9 +953,9 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         Dim donorLines As New List(Of SourceOrderLine)()
         ' Lines with item 0 and lines with IsEntajRow set are never donors. Each source
         ' contributes one parameter pair.
-        For Each sourceRow As DataRow In VelratoOrderWorkflowSql.Query(connection, transaction,
+        For Each sourceRow As DataRow In SilaOrderWorkflowSql.Query(connection, transaction,
             "SELECT h.DocumentType,h.FatoraID,h.IDNumber,ISNULL(h.ItemID,0) AS ItemID," &
-            VelratoOrderFulfilmentService.BaseQtySql("h") & " AS Qty FROM dbo.TblFatoraHaraka h " &
+            SilaOrderFulfilmentService.BaseQtySql("h") & " AS Qty FROM dbo.TblFatoraHaraka h " &
             "WHERE ISNULL(h.ItemID,0)<>0 AND ISNULL(h.IsEntajRow,0)=0 AND (" & String.Join(" OR ", sourceClauses.ToArray()) & ") " &
             "ORDER BY h.FatoraID,h.IDNumber",
             sourceArgs.ToArray()).Rows
@@ -986,7 +986,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
             Next
         Next
         Dim takenByTargets As New Dictionary(Of String, Decimal)()
-        For Each takenRow As DataRow In VelratoOrderWorkflowSql.Query(connection, transaction,
+        For Each takenRow As DataRow In SilaOrderWorkflowSql.Query(connection, transaction,
             "SELECT k.SourceLineID,k.LinkKind,SUM(k.Qty) AS Taken FROM dbo.TblDocumentLink k " &
             "JOIN dbo.TblFatora t ON t.DocumentType=k.TargetDocType AND t.FatoraID=k.TargetFatoraID AND ISNULL(t.Del,0)<>1 " &
             "WHERE k.Del=0 AND NOT (k.TargetDocType=@thisType AND k.TargetFatoraID=@thisId) AND (" & String.Join(" OR ", kindClauses.ToArray()) & ") " &
@@ -1077,7 +1077,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
                                          ByVal tableName As String) As HashSet(Of String)
         ' Identity and computed columns are excluded, so Insert never writes them.
         Dim result As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
-        For Each row As DataRow In VelratoOrderWorkflowSql.Query(connection, transaction,
+        For Each row As DataRow In SilaOrderWorkflowSql.Query(connection, transaction,
             "SELECT name FROM sys.columns WHERE object_id=OBJECT_ID(@t) AND is_identity=0 AND is_computed=0",
             "@t", "dbo." & tableName).Rows
             result.Add(Convert.ToString(row(0), CultureInfo.InvariantCulture))
@@ -1102,14 +1102,14 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         If names.Count = 0 Then Throw New InvalidOperationException("لا توجد حقول صالحة للحفظ في " & tableName)
         If String.IsNullOrWhiteSpace(identityColumn) Then
             Dim sql As String = "INSERT INTO dbo.[" & tableName & "](" & String.Join(",", names) & ") VALUES(" & String.Join(",", parameters) & ");"
-            VelratoOrderWorkflowSql.Execute(connection, transaction, sql, args.ToArray())
+            SilaOrderWorkflowSql.Execute(connection, transaction, sql, args.ToArray())
             Return DBNull.Value
         End If
         ' OUTPUT goes INTO a table variable, since SQL Server rejects a plain OUTPUT clause on a
         ' table with enabled triggers.
         Dim identity As String = "DECLARE @ids TABLE(ID bigint); INSERT INTO dbo.[" & tableName & "](" & String.Join(",", names) &
                                  ") OUTPUT INSERTED.[" & identityColumn & "] INTO @ids(ID) VALUES(" & String.Join(",", parameters) & "); SELECT TOP(1) ID FROM @ids;"
-        Return VelratoOrderWorkflowSql.Scalar(connection, transaction, identity, args.ToArray())
+        Return SilaOrderWorkflowSql.Scalar(connection, transaction, identity, args.ToArray())
     End Function
 
     Friend Shared Sub WriteHistory(ByVal connection As SqlConnection, ByVal transaction As SqlTransaction,
@@ -1122,7 +1122,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         ' Commas and apostrophes become spaces, and the text is cut to 900 characters.
         Dim clean As String = If(details, String.Empty).Replace(",", " ").Replace("'", " ")
         If clean.Length > 900 Then clean = clean.Substring(0, 900)
-        VelratoOrderWorkflowSql.Execute(connection, transaction,
+        SilaOrderWorkflowSql.Execute(connection, transaction,
             "INSERT dbo.TblUserHitory(DocumentType,DocumentID,HarakaType,EventDate,EventTime,HarakaWasf,UserNo,ComputerName) " &
             "VALUES(@s,@f,@h,@date,@time,@w,@u,@pc)",
             "@s", sheetId, "@f", fatoraId, "@h", title, "@date", now.Date,

@@ -45,11 +45,11 @@ Public NotInheritable Class VelratoOrderLegacyLinkService
     End Function
 
     Public Shared Function Ready(connection As SqlConnection, transaction As SqlTransaction) As Boolean
-        VelratoOrderWorkflowSql.RequireOpen(connection, transaction)
+        SilaOrderWorkflowSql.RequireOpen(connection, transaction)
         ' Returns 1 only when TblDocumentLink and its Origin column exist, and no check constraint
         ' mentioning LinkKind lacks the text 4. This is a text match on the constraint definition,
         ' not a parse.
-        Return VelratoOrderWorkflowSql.ToInt(VelratoOrderWorkflowSql.Scalar(connection, transaction,
+        Return SilaOrderWorkflowSql.ToInt(SilaOrderWorkflowSql.Scalar(connection, transaction,
             "SELECT CASE" &
             " WHEN OBJECT_ID(N'dbo.TblDocumentLink',N'U') IS NULL OR COL_LENGTH(N'dbo.TblDocumentLink',N'Origin') IS NULL THEN 0" &
             " WHEN EXISTS(SELECT 1 FROM sys.check_constraints" &
@@ -62,7 +62,7 @@ Public NotInheritable Class VelratoOrderLegacyLinkService
     Public Shared Function Preview(connection As SqlConnection, transaction As SqlTransaction) As DataTable
         ' Reads only and takes no application lock. Its result can differ from what Apply later
         ' writes.
-        VelratoOrderWorkflowSql.RequireOpen(connection, transaction)
+        SilaOrderWorkflowSql.RequireOpen(connection, transaction)
         Dim table = EmptyPreview()
         Dim plan = BuildPlan(connection, transaction)
         For Each link As PlannedLink In plan.Links
@@ -96,12 +96,12 @@ Public NotInheritable Class VelratoOrderLegacyLinkService
         As VelratoOrderLegacyLinkResult
         ' A transaction is required because the application lock and the order locks are held by
         ' it.
-        VelratoOrderWorkflowSql.RequireTransaction(connection, transaction)
+        SilaOrderWorkflowSql.RequireTransaction(connection, transaction)
         If Not Ready(connection, transaction) Then _
             Throw New InvalidOperationException("حدّث قاعدة بيانات الشركة أولًا؛ ربط مستندات الأوامر القديمة يحتاج آخر تحديث للبرنامج.")
         ' The lock is owned by the transaction and released at commit or rollback, so only one
         ' Apply runs at a time. It waits up to 30000 ms; a negative result raises error 51135.
-        VelratoOrderWorkflowSql.Execute(connection, transaction,
+        SilaOrderWorkflowSql.Execute(connection, transaction,
             "DECLARE @r int; EXEC @r=sys.sp_getapplock @Resource=@res,@LockMode='Exclusive'," &
             "@LockOwner='Transaction',@LockTimeout=30000; IF @r<0 THROW 51135,'ORDER_LEGACY_LINK_BUSY',1;",
             "@res", LockResource)
@@ -110,7 +110,7 @@ Public NotInheritable Class VelratoOrderLegacyLinkService
         Dim plan = BuildPlan(connection, transaction)
         Dim orders = OrdersOf(plan)
         For Each orderKey In orders
-            VelratoOrderWorkflowSql.LockDocument(connection, transaction, orderKey.DocType, orderKey.FatoraID)
+            SilaOrderWorkflowSql.LockDocument(connection, transaction, orderKey.DocType, orderKey.FatoraID)
         Next
         ' The first plan only decides which orders to lock. It is rebuilt once those locks are
         ' held, so the links written reflect data no other writer can change until commit. When no
@@ -136,7 +136,7 @@ Public NotInheritable Class VelratoOrderLegacyLinkService
             Next
             ' NOT EXISTS skips any link already stored with the same source line, target line and
             ' kind, and Del 0. Running Apply again therefore does not repeat links.
-            result.LinksWritten += VelratoOrderWorkflowSql.Execute(connection, transaction,
+            result.LinksWritten += SilaOrderWorkflowSql.Execute(connection, transaction,
                 "INSERT dbo.TblDocumentLink(SourceDocType,SourceFatoraID,SourceLineID,TargetDocType," &
                 "TargetFatoraID,TargetLineID,Qty,LinkKind,Origin,SaveUser,SaveDate,SaveTime,Del)" &
                 " SELECT v.sd,v.sf,v.sl,v.td,v.tf,v.tl,CONVERT(decimal(18,3),v.q),CONVERT(tinyint,v.k)," &
@@ -155,9 +155,9 @@ Public NotInheritable Class VelratoOrderLegacyLinkService
 
         For Each order In plan.WorkOrders
             ' A work order found here is not created again, even though it was planned.
-            If VelratoOrderWorkOrderService.FindForOrder(connection, transaction,
+            If SilaOrderWorkOrderService.FindForOrder(connection, transaction,
                 order.OrderSheetID, order.OrderFatoraID) > 0 Then Continue For
-            Dim workOrderId = VelratoOrderWorkOrderService.EnsureForOrder(connection, transaction,
+            Dim workOrderId = SilaOrderWorkOrderService.EnsureForOrder(connection, transaction,
                 order.OrderSheetID, order.OrderFatoraID, actor)
             ' Counted and written to history only when EnsureForOrder returns an id above 0.
             If workOrderId > 0 Then
@@ -221,7 +221,7 @@ Public NotInheritable Class VelratoOrderLegacyLinkService
         ' On a database that is not ready, the plan is empty, so Preview shows no rows.
         If Not Ready(connection, transaction) Then Return plan
         Dim hasEstelam As Boolean =
-            VelratoOrderWorkflowSql.ToInt(VelratoOrderWorkflowSql.Scalar(connection, transaction,
+            SilaOrderWorkflowSql.ToInt(SilaOrderWorkflowSql.Scalar(connection, transaction,
                 "SELECT CASE WHEN COL_LENGTH(N'dbo.TblFatora',N'EstelamType') IS NULL THEN 0 ELSE 1 END")) = 1
         ' The CTE is repeated in front of both statements, because a CTE applies to one statement
         ' only. The DataSet therefore gets two tables, in statement order.
@@ -243,12 +243,12 @@ Public NotInheritable Class VelratoOrderLegacyLinkService
             " WHERE " & LegacyLineFilterSql &
             " ORDER BY d.OrderSheetID,d.OrderFatoraID,y.ItemID,d.DocumentDate,d.DocumentType,d.FatoraID,y.IDNumber; " &
             cte & "SELECT h.DocumentType AS OrderSheetID,h.FatoraID AS OrderFatoraID,h.IDNumber AS LineID," &
-            "ISNULL(h.ItemID,0) AS ItemID," & VelratoOrderFulfilmentService.BaseQtySql("h") & " AS Qty FROM dbo.TblFatoraHaraka h" &
+            "ISNULL(h.ItemID,0) AS ItemID," & SilaOrderFulfilmentService.BaseQtySql("h") & " AS Qty FROM dbo.TblFatoraHaraka h" &
             " WHERE ISNULL(h.ItemID,0)<>0 AND ISNULL(h.IsEntajRow,0)=0 AND EXISTS(SELECT 1 FROM legdoc d" &
             " WHERE d.OrderSheetID=h.DocumentType AND d.OrderFatoraID=h.FatoraID)" &
             " ORDER BY h.DocumentType,h.FatoraID,h.ItemID,h.IDNumber;"
         Dim ds As New DataSet() With {.Locale = CultureInfo.InvariantCulture}
-        Using command = VelratoOrderWorkflowSql.NewCommand(connection, transaction, sql)
+        Using command = SilaOrderWorkflowSql.NewCommand(connection, transaction, sql)
             Using adapter As New SqlDataAdapter(command)
                 adapter.Fill(ds)
             End Using
@@ -258,30 +258,30 @@ Public NotInheritable Class VelratoOrderLegacyLinkService
 
         Dim byOrder As New Dictionary(Of String, List(Of OrderLine))(StringComparer.Ordinal)
         For Each row As DataRow In orderLines.Rows
-            Dim key = GroupKey(VelratoOrderWorkflowSql.ToLong(row("OrderSheetID")), VelratoOrderWorkflowSql.ToLong(row("OrderFatoraID")),
-                VelratoOrderWorkflowSql.ToLong(row("ItemID")))
+            Dim key = GroupKey(SilaOrderWorkflowSql.ToLong(row("OrderSheetID")), SilaOrderWorkflowSql.ToLong(row("OrderFatoraID")),
+                SilaOrderWorkflowSql.ToLong(row("ItemID")))
             Dim list As List(Of OrderLine) = Nothing
             If Not byOrder.TryGetValue(key, list) Then
                 list = New List(Of OrderLine)()
                 byOrder(key) = list
             End If
             list.Add(New OrderLine() With {
-                .LineID = VelratoOrderWorkflowSql.ToLong(row("LineID")),
-                .Qty = Math.Max(0D, VelratoOrderWorkflowSql.ToDec(row("Qty")))})
+                .LineID = SilaOrderWorkflowSql.ToLong(row("LineID")),
+                .Qty = Math.Max(0D, SilaOrderWorkflowSql.ToDec(row("Qty")))})
         Next
 
-        For Each itemGroup In links.Rows.Cast(Of DataRow)().GroupBy(Function(row) GroupKey(VelratoOrderWorkflowSql.ToLong(row("OrderSheetID")),
-            VelratoOrderWorkflowSql.ToLong(row("OrderFatoraID")), VelratoOrderWorkflowSql.ToLong(row("ItemID"))))
+        For Each itemGroup In links.Rows.Cast(Of DataRow)().GroupBy(Function(row) GroupKey(SilaOrderWorkflowSql.ToLong(row("OrderSheetID")),
+            SilaOrderWorkflowSql.ToLong(row("OrderFatoraID")), SilaOrderWorkflowSql.ToLong(row("ItemID"))))
             Dim lines As List(Of OrderLine) = Nothing
             ' Document lines whose item has no line on the order produce no link.
             If Not byOrder.TryGetValue(itemGroup.Key, lines) OrElse lines.Count = 0 Then Continue For
-            Dim estelamVoucher = itemGroup.Where(Function(row) VelratoOrderWorkflowSql.ToInt(row("BookType")) = 16 AndAlso
-                VelratoOrderWorkflowSql.ToInt(row("Est")) = 0).ToList()
-            Dim deliveryVoucher = itemGroup.Where(Function(row) VelratoOrderWorkflowSql.ToInt(row("BookType")) = 16 AndAlso
-                VelratoOrderWorkflowSql.ToInt(row("Est")) = 1).ToList()
-            Dim deliveryNote = itemGroup.Where(Function(row) VelratoOrderWorkflowSql.ToInt(row("BookType")) = 15).ToList()
-            Dim salesInvoice = itemGroup.Where(Function(row) VelratoOrderWorkflowSql.ToInt(row("BookType")) = 1).ToList()
-            Dim salesReturn = itemGroup.Where(Function(row) VelratoOrderWorkflowSql.ToInt(row("BookType")) = 3).ToList()
+            Dim estelamVoucher = itemGroup.Where(Function(row) SilaOrderWorkflowSql.ToInt(row("BookType")) = 16 AndAlso
+                SilaOrderWorkflowSql.ToInt(row("Est")) = 0).ToList()
+            Dim deliveryVoucher = itemGroup.Where(Function(row) SilaOrderWorkflowSql.ToInt(row("BookType")) = 16 AndAlso
+                SilaOrderWorkflowSql.ToInt(row("Est")) = 1).ToList()
+            Dim deliveryNote = itemGroup.Where(Function(row) SilaOrderWorkflowSql.ToInt(row("BookType")) = 15).ToList()
+            Dim salesInvoice = itemGroup.Where(Function(row) SilaOrderWorkflowSql.ToInt(row("BookType")) = 1).ToList()
+            Dim salesReturn = itemGroup.Where(Function(row) SilaOrderWorkflowSql.ToInt(row("BookType")) = 3).ToList()
             ' Each call has its own allocated array. Receipts, delivery notes and invoices each
             ' fill the order lines from the first line, without using up each other's room.
             FillForward(lines, estelamVoucher, SilaDocumentLinkKind.Produce, "استلام إنتاج", plan.Links, Nothing)
@@ -305,7 +305,7 @@ Public NotInheritable Class VelratoOrderLegacyLinkService
         Dim allocated(lines.Count - 1) As Decimal
         Dim index As Integer = 0
         For Each target In targets
-            Dim left As Decimal = VelratoOrderWorkflowSql.ToDec(target("Qty"))
+            Dim left As Decimal = SilaOrderWorkflowSql.ToDec(target("Qty"))
             ' The index is shared across all targets, so each later document continues from the
             ' line where the previous one stopped. Example: lines of 5 and 3, then documents of 6
             ' and 4. The first document gives 5 to line one and 1 to line two. The second gives
@@ -341,7 +341,7 @@ Public NotInheritable Class VelratoOrderLegacyLinkService
         If returns.Count = 0 Then Return
         Dim allocated(lines.Count - 1) As Decimal
         For Each target In returns
-            Dim left As Decimal = VelratoOrderWorkflowSql.ToDec(target("Qty"))
+            Dim left As Decimal = SilaOrderWorkflowSql.ToDec(target("Qty"))
             ' Each return starts again from the last line, but allocated keeps what earlier
             ' returns took. Example: billed 5 and 4, return 6: 4 goes to line two, then 2 to line
             ' one. Any quantity beyond the total billed gets no link.
@@ -362,15 +362,15 @@ Public NotInheritable Class VelratoOrderLegacyLinkService
         ' Candidates do not depend on the links. A qualifying order gets a planned work order even
         ' without any legacy document.
         If Not VelratoOrderWorkflowSettings.WorkOrdersActive(connection, transaction) OrElse
-            Not VelratoOrderWorkOrderService.LinkColumnsReady(connection, transaction) Then Return
+            Not SilaOrderWorkOrderService.LinkColumnsReady(connection, transaction) Then Return
         Dim hasTypedLink As Boolean =
-            VelratoOrderWorkflowSql.ToInt(VelratoOrderWorkflowSql.Scalar(connection, transaction,
+            SilaOrderWorkflowSql.ToInt(SilaOrderWorkflowSql.Scalar(connection, transaction,
                 "SELECT CASE WHEN COL_LENGTH(N'dbo.TblGarmetraAmal',N'FatoraType') IS NULL" &
                 " OR COL_LENGTH(N'dbo.TblGarmetraAmal',N'FatoraID') IS NULL THEN 0 ELSE 1 END")) = 1
         ' The order must be on an OrderWorkflow sheet and have OrderState 1. It needs a line
         ' without IsEntajRow whose item type text is 3, and no undeleted work order already tied
         ' to it. The FatoraType/FatoraID match is used only when both columns exist.
-        Dim dt = VelratoOrderWorkflowSql.Query(connection, transaction,
+        Dim dt = SilaOrderWorkflowSql.Query(connection, transaction,
             "SELECT f.DocumentType AS OrderSheetID,f.FatoraID AS OrderFatoraID," &
             "ISNULL(CONVERT(nvarchar(50),f.DocumentNo),N'') AS OrderNo," &
             "ISNULL(s.SheetName,N'') AS OrderSheetName" &
@@ -386,8 +386,8 @@ Public NotInheritable Class VelratoOrderLegacyLinkService
             " ORDER BY f.DocumentType,f.FatoraID")
         For Each row As DataRow In dt.Rows
             plan.WorkOrders.Add(New PlannedWorkOrder() With {
-                .OrderSheetID = VelratoOrderWorkflowSql.ToLong(row("OrderSheetID")),
-                .OrderFatoraID = VelratoOrderWorkflowSql.ToLong(row("OrderFatoraID")),
+                .OrderSheetID = SilaOrderWorkflowSql.ToLong(row("OrderSheetID")),
+                .OrderFatoraID = SilaOrderWorkflowSql.ToLong(row("OrderFatoraID")),
                 .OrderNo = Convert.ToString(row("OrderNo"), CultureInfo.InvariantCulture).Trim(),
                 .OrderSheetName = Convert.ToString(row("OrderSheetName"), CultureInfo.InvariantCulture).Trim()})
         Next
@@ -396,16 +396,16 @@ Public NotInheritable Class VelratoOrderLegacyLinkService
     Private Shared Function NewLink(target As DataRow, sourceLineId As Long, qty As Decimal, kind As SilaDocumentLinkKind,
         caption As String) As PlannedLink
         Return New PlannedLink() With {
-            .OrderSheetID = VelratoOrderWorkflowSql.ToLong(target("OrderSheetID")),
-            .OrderFatoraID = VelratoOrderWorkflowSql.ToLong(target("OrderFatoraID")),
+            .OrderSheetID = SilaOrderWorkflowSql.ToLong(target("OrderSheetID")),
+            .OrderFatoraID = SilaOrderWorkflowSql.ToLong(target("OrderFatoraID")),
             .OrderNo = Convert.ToString(target("OrderNo"), CultureInfo.InvariantCulture).Trim(),
             .OrderSheetName = Convert.ToString(target("OrderSheetName"), CultureInfo.InvariantCulture).Trim(),
-            .SourceLineID = sourceLineId, .TargetDocType = VelratoOrderWorkflowSql.ToLong(target("TargetDocType")),
-            .TargetFatoraID = VelratoOrderWorkflowSql.ToLong(target("TargetFatoraID")),
+            .SourceLineID = sourceLineId, .TargetDocType = SilaOrderWorkflowSql.ToLong(target("TargetDocType")),
+            .TargetFatoraID = SilaOrderWorkflowSql.ToLong(target("TargetFatoraID")),
             .TargetDocNo = Convert.ToString(target("TargetDocNo"), CultureInfo.InvariantCulture).Trim(),
             .TargetSheetName = Convert.ToString(target("TargetSheetName"), CultureInfo.InvariantCulture).Trim(),
-            .TargetLineID = VelratoOrderWorkflowSql.ToLong(target("TargetLineID")),
-            .ItemID = VelratoOrderWorkflowSql.ToLong(target("ItemID")),
+            .TargetLineID = SilaOrderWorkflowSql.ToLong(target("TargetLineID")),
+            .ItemID = SilaOrderWorkflowSql.ToLong(target("ItemID")),
             .ItemName = Convert.ToString(target("ItemName"), CultureInfo.InvariantCulture).Trim(),
             .Qty = Decimal.Round(qty, 3), .Kind = kind, .TypeCaption = caption}
     End Function

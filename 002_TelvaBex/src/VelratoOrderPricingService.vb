@@ -28,13 +28,13 @@ Public NotInheritable Class VelratoOrderPricingService
     ''' </summary>
     Public Shared Function UnpricedLines(connection As SqlConnection, transaction As SqlTransaction,
                                          orderSheet As Long, orderId As Long) As List(Of VelratoOrderLineProgress)
-        VelratoOrderWorkflowSql.RequireOpen(connection, transaction)
+        SilaOrderWorkflowSql.RequireOpen(connection, transaction)
         ' An order id of zero or less, or a book that is not an order book (type 17), gives an
         ' empty list rather than an error.
         If orderId <= 0 Then Return New List(Of VelratoOrderLineProgress)
         Dim book = VelratoOrderWorkflowSettings.ReadBook(connection, transaction, orderSheet)
         If book.BookType <> 17 Then Return New List(Of VelratoOrderLineProgress)
-        Return VelratoOrderFulfilmentService.LineProgress(connection, transaction, orderSheet, orderId) _
+        Return SilaOrderFulfilmentService.LineProgress(connection, transaction, orderSheet, orderId) _
             .Where(Function(line) IsUnpricedLine(line)).ToList()
     End Function
 
@@ -65,7 +65,7 @@ Public NotInheritable Class VelratoOrderPricingService
                                       orderSheet As Long, orderId As Long, prices As Dictionary(Of Long, Decimal),
                                       actor As Long,
                                       Optional canExecute As Func(Of String, Boolean) = Nothing) As VelratoOrderPricingResult
-        VelratoOrderWorkflowSql.RequireTransaction(connection, transaction)
+        SilaOrderWorkflowSql.RequireTransaction(connection, transaction)
         Dim result As New VelratoOrderPricingResult()
         If orderId <= 0 OrElse prices Is Nothing OrElse prices.Count = 0 Then
             result.Message = "لا توجد أسعار مدخلة لتسعير الأمر."
@@ -79,7 +79,7 @@ Public NotInheritable Class VelratoOrderPricingService
 
         ' A supplied delegate replaces the host permission check. Without one, the host's
         ' CanExecute decides.
-        Dim permission = If(canExecute, New Func(Of String, Boolean)(AddressOf VelratoOrderWorkflowHost.CanExecute))
+        Dim permission = If(canExecute, New Func(Of String, Boolean)(AddressOf SilaOrderWorkflowHost.CanExecute))
         If Not permission.Invoke(PricePermissionKey) Then
             result.NeedsPermission = True
             result.Message = "عذرًا... ليست لديك صلاحية «تسعير أمر البيع». يمنحها المدير من شاشة «الصلاحيات» ضمن «أمر البيع»."
@@ -91,7 +91,7 @@ Public NotInheritable Class VelratoOrderPricingService
             result.Message = "التسعير لأمر البيع فقط."
             Return result
         End If
-        If VelratoOrderWorkflowSql.ToInt(VelratoOrderWorkflowSql.Scalar(connection, transaction,
+        If SilaOrderWorkflowSql.ToInt(SilaOrderWorkflowSql.Scalar(connection, transaction,
             "SELECT COUNT(*) FROM dbo.TblFatora WHERE DocumentType=@d AND FatoraID=@f AND ISNULL(Del,0)<>1",
             "@d", orderSheet, "@f", orderId)) = 0 Then
             result.Message = "أمر البيع غير موجود أو محذوف."
@@ -99,7 +99,7 @@ Public NotInheritable Class VelratoOrderPricingService
         End If
         ' The document is locked before the unpriced lines are read, so the set checked below
         ' cannot change under this transaction.
-        VelratoOrderWorkflowSql.LockDocument(connection, transaction, orderSheet, orderId)
+        SilaOrderWorkflowSql.LockDocument(connection, transaction, orderSheet, orderId)
 
         ' الأسطر غير المسعَّرة إطار ثابت: لا يدخله إلا سطر موجود فيها ولم يُسعَّر من قبل.
         Dim orderLines = UnpricedLines(connection, transaction, orderSheet, orderId).
@@ -117,21 +117,21 @@ Public NotInheritable Class VelratoOrderPricingService
             Return result
         End If
 
-        VelratoInventoryAtomicOperations.AcquireInvoicePostingLock(connection, transaction)
+        SilaInventoryAtomicOperations.AcquireInvoicePostingLock(connection, transaction)
         Dim settings = VelratoOrderWorkflowSettings.Read(connection, transaction)
         ' Receipt revaluation, journal rebuild, item cost refresh and permit restamping all run
         ' only when production valuation is 2 and work orders are active.
         Dim rerate = settings.ProductionValuation = 2 AndAlso VelratoOrderWorkflowSettings.WorkOrdersActive(settings)
-        Dim totals = VelratoOrderWorkflowSql.Query(connection, transaction,
+        Dim totals = SilaOrderWorkflowSql.Query(connection, transaction,
             "SELECT TOP(1) ISNULL(CurrFatoraTotal,0) AS OldTotal,ISNULL(CurrFatoraAlkhasm,0) AS OldDiscount," &
             "ISNULL(NULLIF(CurrSarf,0),1) AS OrderRate FROM dbo.TblFatora WHERE DocumentType=@d AND FatoraID=@f",
             "@d", orderSheet, "@f", orderId)
-        Dim orderRate = VelratoOrderWorkflowSql.ToDec(totals.Rows(0)("OrderRate"))
+        Dim orderRate = SilaOrderWorkflowSql.ToDec(totals.Rows(0)("OrderRate"))
         If orderRate <= 0D Then orderRate = 1D
         ' The old total and discount are captured before any line changes, because
         ' RefreshHeaderTotals scales the discount by the ratio of the new total to the old one.
-        Dim oldTotal = VelratoOrderWorkflowSql.ToDec(totals.Rows(0)("OldTotal"))
-        Dim oldDiscount = VelratoOrderWorkflowSql.ToDec(totals.Rows(0)("OldDiscount"))
+        Dim oldTotal = SilaOrderWorkflowSql.ToDec(totals.Rows(0)("OldTotal"))
+        Dim oldDiscount = SilaOrderWorkflowSql.ToDec(totals.Rows(0)("OldDiscount"))
 
         ' 1) أسطر الأمر: السعر المدخل على كامل كميات الأمر.
         For Each pair In prices
@@ -139,7 +139,7 @@ Public NotInheritable Class VelratoOrderPricingService
             ' The CurrSar=0 guard together with the exactly-one-row check catches a concurrent
             ' pricing. The throw leaves rollback of the transaction to the caller. With price 2.5
             ' and line rate 3.75, Sar is 9.375. With a quantity of 4, Sum is 10.
-            If VelratoOrderWorkflowSql.Execute(connection, transaction,
+            If SilaOrderWorkflowSql.Execute(connection, transaction,
                 "UPDATE dbo.TblFatoraHaraka SET CurrSar=@p,Sar=ROUND(@p*ISNULL(NULLIF(CurrSarf,0),1),6)," &
                 "[Sum]=ROUND(@p*ISNULL(FatoraKmia,0),3) WHERE DocumentType=@d AND FatoraID=@f AND IDNumber=@line" &
                 " AND ISNULL(CurrSar,0)=0", "@p", Decimal.Round(pair.Value, 6), "@d", orderSheet, "@f", orderId, "@line", pair.Key) <> 1 Then
@@ -154,7 +154,7 @@ Public NotInheritable Class VelratoOrderPricingService
             ' Rows are sorted by receipt and then by line, so each receipt's lines are contiguous.
             ' The grouping loop below depends on this order. Only receipt lines whose ItemCost is
             ' still zero are picked.
-            Dim links = VelratoOrderWorkflowSql.Query(connection, transaction,
+            Dim links = SilaOrderWorkflowSql.Query(connection, transaction,
                 "SELECT k.SourceLineID AS OrderLineID,k.TargetFatoraID AS ReceiptID,k.TargetDocType AS ReceiptSheet," &
                 "h.IDNumber AS ReceiptLine,ISNULL(NULLIF(h.UnitKmia,0),1) AS ReceiptUnitKmia,ISNULL(h.FatoraKmia,0) AS ReceiptQty," &
                 "ISNULL(NULLIF(h.CurrSarf,0),1) AS ReceiptRate FROM dbo.TblDocumentLink k" &
@@ -166,24 +166,24 @@ Public NotInheritable Class VelratoOrderPricingService
                 " AND k.LinkKind=4 AND k.Del=0 AND ISNULL(k.Origin,0)=0 AND ISNULL(h.ItemCost,0)=0 ORDER BY k.TargetFatoraID,h.IDNumber",
                 "@d", orderSheet, "@f", orderId)
             ' InventoryCostTotal is written only when that column exists in the table.
-            Dim locked = VelratoOrderWorkflowSql.ToInt(VelratoOrderWorkflowSql.Scalar(connection, transaction,
+            Dim locked = SilaOrderWorkflowSql.ToInt(SilaOrderWorkflowSql.Scalar(connection, transaction,
                 "SELECT CASE WHEN COL_LENGTH(N'dbo.TblFatoraHaraka',N'InventoryCostTotal') IS NULL THEN 0 ELSE 1 END")) = 1
             Dim periods As New List(Of KeyValuePair(Of Long, Long))()
             Dim currentPeriod As Long = 0
             Dim currentOldTotal As Decimal = 0D
             Dim currentOldDiscount As Decimal = 0D
             For Each row As DataRow In links.Rows
-                Dim receiptId = VelratoOrderWorkflowSql.ToLong(row("ReceiptID"))
-                Dim receiptSheet = VelratoOrderWorkflowSql.ToLong(row("ReceiptSheet"))
-                Dim orderLine = orderLines(VelratoOrderWorkflowSql.ToLong(row("OrderLineID")))
+                Dim receiptId = SilaOrderWorkflowSql.ToLong(row("ReceiptID"))
+                Dim receiptSheet = SilaOrderWorkflowSql.ToLong(row("ReceiptSheet"))
+                Dim orderLine = orderLines(SilaOrderWorkflowSql.ToLong(row("OrderLineID")))
                 Dim moneyPrice = prices(orderLine.LineID)
                 Dim stockFactor = If(orderLine.UnitFactor <= 0D, 1D, orderLine.UnitFactor)
                 ' The entered price is turned into a local price per stock unit. For example,
                 ' price 10, order rate 3.75 and unit factor 12 give 37.5 / 12 = 3.125.
                 Dim basePrice = Decimal.Round(moneyPrice * orderRate / stockFactor, 6)
-                Dim receiptUnitKmia = VelratoOrderWorkflowSql.ToDec(row("ReceiptUnitKmia"))
-                Dim receiptQty = VelratoOrderWorkflowSql.ToDec(row("ReceiptQty"))
-                Dim receiptRate = VelratoOrderWorkflowSql.ToDec(row("ReceiptRate"))
+                Dim receiptUnitKmia = SilaOrderWorkflowSql.ToDec(row("ReceiptUnitKmia"))
+                Dim receiptQty = SilaOrderWorkflowSql.ToDec(row("ReceiptQty"))
+                Dim receiptRate = SilaOrderWorkflowSql.ToDec(row("ReceiptRate"))
                 If receiptRate <= 0D Then receiptRate = 1D
                 ' Continuing the example: a receipt unit of 12 gives a local value of 37.5. A
                 ' receipt rate of 3.75 gives CurrSar 10. A quantity of 5 gives Sum 50.
@@ -195,20 +195,20 @@ Public NotInheritable Class VelratoOrderPricingService
                 If receiptId <> currentPeriod Then
                     If currentPeriod > 0 Then RefreshHeaderTotals(connection, transaction, periods(periods.Count - 1).Key, periods(periods.Count - 1).Value, currentOldTotal, currentOldDiscount)
                     currentPeriod = receiptId
-                    Dim receiptTotals = VelratoOrderWorkflowSql.Query(connection, transaction,
+                    Dim receiptTotals = SilaOrderWorkflowSql.Query(connection, transaction,
                         "SELECT TOP(1) ISNULL(CurrFatoraTotal,0) AS OldTotal,ISNULL(CurrFatoraAlkhasm,0) AS OldDiscount" &
                         " FROM dbo.TblFatora WHERE DocumentType=@d AND FatoraID=@f", "@d", receiptSheet, "@f", receiptId)
-                    currentOldTotal = VelratoOrderWorkflowSql.ToDec(receiptTotals.Rows(0)("OldTotal"))
-                    currentOldDiscount = VelratoOrderWorkflowSql.ToDec(receiptTotals.Rows(0)("OldDiscount"))
+                    currentOldTotal = SilaOrderWorkflowSql.ToDec(receiptTotals.Rows(0)("OldTotal"))
+                    currentOldDiscount = SilaOrderWorkflowSql.ToDec(receiptTotals.Rows(0)("OldDiscount"))
                     periods.Add(New KeyValuePair(Of Long, Long)(receiptSheet, receiptId))
                 End If
 
-                VelratoOrderWorkflowSql.Execute(connection, transaction,
+                SilaOrderWorkflowSql.Execute(connection, transaction,
                     "UPDATE dbo.TblFatoraHaraka SET ItemCost=@base,CurrSar=@curr,Sar=@local,[Sum]=@sum" &
                     If(locked, ",InventoryCostTotal=ROUND(@base*ISNULL(Kmia,0),3)", "") &
                     " WHERE DocumentType=@d AND FatoraID=@f AND IDNumber=@line",
                     "@base", basePrice, "@curr", receiptCurrSar, "@local", localValue, "@sum", receiptSum,
-                    "@d", receiptSheet, "@f", receiptId, "@line", VelratoOrderWorkflowSql.ToLong(row("ReceiptLine")))
+                    "@d", receiptSheet, "@f", receiptId, "@line", SilaOrderWorkflowSql.ToLong(row("ReceiptLine")))
                 result.RevaluedReceiptLines += 1
             Next
 
@@ -248,25 +248,25 @@ Public NotInheritable Class VelratoOrderPricingService
                 ' تحديث أرصدة المخزون وكلفة الأصناف لأسطر الاستلام المعاد تقييمها.
                 Dim stockRows As New List(Of Long)()
                 For Each period In periods
-                    Dim items = VelratoOrderWorkflowSql.Query(connection, transaction,
+                    Dim items = SilaOrderWorkflowSql.Query(connection, transaction,
                         "SELECT DISTINCT ItemID,StoreID FROM dbo.TblFatoraHaraka WHERE FatoraID=@f AND DocumentType=@s",
                         "@f", period.Value, "@s", period.Key)
-                    stockRows.AddRange(VelratoInventoryAtomicOperations.RefreshStockScope(
+                    stockRows.AddRange(SilaInventoryAtomicOperations.RefreshStockScope(
                         items, connection, transaction, False, period.Value, period.Key, False, False))
                 Next
                 ' The setting row for the actor's group is preferred over the group-0 row, with
                 ' ties broken by IDNumber. An unknown user falls back to group 0.
-                Dim enforceMinimumSalesPrice As Boolean = VelratoOrderWorkflowSql.ToInt(VelratoOrderWorkflowSql.Scalar(connection, transaction,
+                Dim enforceMinimumSalesPrice As Boolean = SilaOrderWorkflowSql.ToInt(SilaOrderWorkflowSql.Scalar(connection, transaction,
                     "DECLARE @g bigint=ISNULL((SELECT TOP(1) GroupNo FROM dbo.TblUser WHERE UserNo=@u),0); " &
                     "SELECT TOP(1) CONVERT(int,ISNULL(CostAsSarShra,0)) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0) IN(@g,0) " &
                     "ORDER BY CASE WHEN ISNULL(ProgGroupNo,0)=@g AND @g<>0 THEN 0 ELSE 1 END,IDNumber",
                     "@u", actor)) <> 0
-                Dim refreshResults = VelratoItemCostService.RefreshItems(connection, transaction, stockRows, enforceMinimumSalesPrice)
+                Dim refreshResults = SilaItemCostService.RefreshItems(connection, transaction, stockRows, enforceMinimumSalesPrice)
                 ' The first failing item, in ascending item id order, sets the message and returns
                 ' with Done False. Earlier writes stay in the transaction for the caller to keep
                 ' or roll back.
                 For Each itemId In stockRows.Distinct().OrderBy(Function(value) value)
-                    Dim refreshResult As VelratoItemCostRefreshResult = Nothing
+                    Dim refreshResult As SilaItemCostRefreshResult = Nothing
                     If refreshResults.TryGetValue(itemId, refreshResult) AndAlso
                        refreshResult IsNot Nothing AndAlso Not refreshResult.Success Then
                         result.Message = refreshResult.ErrorMessage
@@ -285,7 +285,7 @@ Public NotInheritable Class VelratoOrderPricingService
                 ' This is the quantity-weighted ItemCost of linked production receipts that are
                 ' neither waiting nor deleted. For example, 4 at 10 and 6 at 15 give 130 / 10 =
                 ' 13.
-                Dim constructionCost = VelratoOrderWorkflowSql.ToDec(VelratoOrderWorkflowSql.Scalar(connection, transaction,
+                Dim constructionCost = SilaOrderWorkflowSql.ToDec(SilaOrderWorkflowSql.Scalar(connection, transaction,
                     "SELECT CASE WHEN SUM(ph.Kmia)>0 THEN SUM(ISNULL(ph.ItemCost,0)*ph.Kmia)/SUM(ph.Kmia) ELSE 0 END FROM dbo.TblDocumentLink k" &
                     " JOIN dbo.TblFatora pf ON pf.DocumentType=k.TargetDocType AND pf.FatoraID=k.TargetFatoraID" &
                     " AND ISNULL(pf.DocumentWait,0)<>1 AND ISNULL(pf.Del,0)<>1" &
@@ -295,12 +295,12 @@ Public NotInheritable Class VelratoOrderPricingService
                     "@d", orderSheet, "@f", orderId, "@line", pair.Key))
                 ' When the receipts have no quantity, the item's own ItemCost is used instead.
                 If constructionCost <= 0D Then
-                    constructionCost = VelratoOrderWorkflowSql.ToDec(VelratoOrderWorkflowSql.Scalar(connection, transaction,
+                    constructionCost = SilaOrderWorkflowSql.ToDec(SilaOrderWorkflowSql.Scalar(connection, transaction,
                         "SELECT ISNULL(i.ItemCost,0) FROM dbo.TblItem i WHERE i.ItemID=@item", "@item", line.ItemID))
                 End If
                 ' Only permit lines linked with kind 1 and having KmiaPay above zero are stamped.
                 ' The affected row count is added to the result.
-                result.RestampedPermitLines += VelratoOrderWorkflowSql.Execute(connection, transaction,
+                result.RestampedPermitLines += SilaOrderWorkflowSql.Execute(connection, transaction,
                     "UPDATE ph SET ph.ItemCost=@cost FROM dbo.TblFatoraHaraka ph" &
                     " JOIN dbo.TblDocumentLink k ON k.TargetDocType=ph.DocumentType AND k.TargetFatoraID=ph.FatoraID AND k.TargetLineID=ph.IDNumber" &
                     " JOIN dbo.TblFatora pf ON pf.DocumentType=ph.DocumentType AND pf.FatoraID=ph.FatoraID" &
@@ -332,17 +332,17 @@ Public NotInheritable Class VelratoOrderPricingService
     ''' </summary>
     Private Shared Sub RefreshHeaderTotals(connection As SqlConnection, transaction As SqlTransaction,
                                            sheetId As Long, fatoraId As Long, oldTotal As Decimal, oldDiscount As Decimal)
-        Dim rate = VelratoOrderWorkflowSql.ToDec(VelratoOrderWorkflowSql.Scalar(connection, transaction,
+        Dim rate = SilaOrderWorkflowSql.ToDec(SilaOrderWorkflowSql.Scalar(connection, transaction,
             "SELECT ISNULL(NULLIF(CurrSarf,0),1) FROM dbo.TblFatora WHERE DocumentType=@d AND FatoraID=@f",
             "@d", sheetId, "@f", fatoraId))
-        Dim goodsTotal = VelratoOrderWorkflowSql.ToDec(VelratoOrderWorkflowSql.Scalar(connection, transaction,
+        Dim goodsTotal = SilaOrderWorkflowSql.ToDec(SilaOrderWorkflowSql.Scalar(connection, transaction,
             "SELECT ISNULL(SUM(ISNULL([Sum],0)),0) FROM dbo.TblFatoraHaraka WHERE DocumentType=@d AND FatoraID=@f AND ISNULL(ItemID,0)<>0 AND ISNULL(IsEntajRow,0)=0",
             "@d", sheetId, "@f", fatoraId))
         Dim discount = If(oldTotal > 0D AndAlso oldDiscount > 0D,
                           Decimal.Round(oldDiscount * Math.Min(1D, goodsTotal / oldTotal), 3), 0D)
         Dim net = Decimal.Round(goodsTotal - discount, 3)
         ' Local amounts are the currency amounts times the document rate, rounded to 3 places.
-        VelratoOrderWorkflowSql.Execute(connection, transaction,
+        SilaOrderWorkflowSql.Execute(connection, transaction,
             "UPDATE dbo.TblFatora SET CurrFatoraTotal=@t,CurrFatoraAlkhasm=@k,CurrFatoraAlsafy=@n,CurrFatoraAlbaqy=@n," &
             "FatoraTotal=ROUND(@t*@rate,3),FatoraAlkhasm=ROUND(@k*@rate,3),FatoraAlsafy=ROUND(@n*@rate,3),FatoraAlbaqy=ROUND(@n*@rate,3)" &
             " WHERE DocumentType=@d AND FatoraID=@f",

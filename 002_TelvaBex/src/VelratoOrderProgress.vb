@@ -106,7 +106,7 @@ Public NotInheritable Class VelratoOrderLineProgress
     ''' <summary>Quantity still to bill, under the selected billing policy.</summary>
     Public Function RemainingToBill(policy As VelratoOrderBillingPolicy, Optional basis As SilaOrderBillBasis = SilaOrderBillBasis.Auto) As Decimal
         ' EffectiveBasis resolves Auto against the policy before the basis is compared.
-        If VelratoOrderFulfilmentService.EffectiveBasis(policy, basis) = SilaOrderBillBasis.Ordered Then
+        If SilaOrderFulfilmentService.EffectiveBasis(policy, basis) = SilaOrderBillBasis.Ordered Then
             Return Math.Max(0D, Ordered - BilledAll)
         End If
         ' Here only posted deliveries are billable, while BilledAll also subtracts pending

@@ -80,23 +80,23 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
 
             ' More than one TblFatora row can match a document. The row with the lowest
             ' IDNumber is taken as the header, and deleted rows are skipped.
-            Dim head As DataTable = VelratoOrderWorkflowSql.Query(cn, Nothing,
+            Dim head As DataTable = SilaOrderWorkflowSql.Query(cn, Nothing,
                 "SELECT TOP(1) ISNULL(DocumentWait,0) AS DocumentWait,CONVERT(int,ISNULL(OrderState,0)) AS OrderState," &
                 "FulfilState,BillState,ISNULL(FatoraAlsafy,0) AS Net FROM dbo.TblFatora " &
                 "WHERE DocumentType=@d AND FatoraID=@f AND ISNULL(Del,0)<>1 ORDER BY IDNumber",
                 "@d", sheetId, "@f", fatoraId)
             If head.Rows.Count = 0 Then Return result
             result.Exists = True
-            result.DocumentWait = VelratoOrderWorkflowSql.ToInt(head.Rows(0)("DocumentWait"))
-            result.OrderState = CType(VelratoOrderWorkflowSql.ToInt(head.Rows(0)("OrderState")), SilaOrderState)
+            result.DocumentWait = SilaOrderWorkflowSql.ToInt(head.Rows(0)("DocumentWait"))
+            result.OrderState = CType(SilaOrderWorkflowSql.ToInt(head.Rows(0)("OrderState")), SilaOrderState)
             ' The net amount is kept as a magnitude, so a negative stored net shows as
             ' positive.
-            result.NetAmount = Math.Abs(VelratoOrderWorkflowSql.ToDec(head.Rows(0)("Net")))
+            result.NetAmount = Math.Abs(SilaOrderWorkflowSql.ToDec(head.Rows(0)("Net")))
 
             Select Case result.Role
                 Case VelratoOrderStripRole.Order, VelratoOrderStripRole.Predecessor
                     Dim summary As VelratoOrderProgressSummary =
-                        VelratoOrderFulfilmentService.Summary(cn, Nothing, sheetId, fatoraId)
+                        SilaOrderFulfilmentService.Summary(cn, Nothing, sheetId, fatoraId)
                     result.FulfilState = summary.FulfilState
                     result.BillState = summary.BillState
                     For Each row As VelratoOrderLineProgress In summary.Lines
@@ -112,7 +112,7 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
                         If result.Role = VelratoOrderStripRole.Order Then
                             ' Per-line progress is kept only for the Order role. It is keyed
                             ' by LineID and converted into the line's own unit.
-                            result.LineProgress(row.LineID) = New VelratoOrderStripLineProgress With {
+                            result.LineProgress(row.LineID) = New SilaOrderStripLineProgress With {
                                 .LineID = row.LineID,
                                 .Ordered = row.InLineUnit(row.Ordered),
                                 .Fulfilled = row.InLineUnit(row.FulfilledPosted),
@@ -140,9 +140,9 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
                     Next
                     ' الدقة في مستوى السجل الحاضر؛ ترحيل الحالة الناقصة عند الاختلاف.
                     Dim storedFulfil As Integer =
-                        If(IsDBNull(head.Rows(0)("FulfilState")), -1, VelratoOrderWorkflowSql.ToInt(head.Rows(0)("FulfilState")))
+                        If(IsDBNull(head.Rows(0)("FulfilState")), -1, SilaOrderWorkflowSql.ToInt(head.Rows(0)("FulfilState")))
                     Dim storedBill As Integer =
-                        If(IsDBNull(head.Rows(0)("BillState")), -1, VelratoOrderWorkflowSql.ToInt(head.Rows(0)("BillState")))
+                        If(IsDBNull(head.Rows(0)("BillState")), -1, SilaOrderWorkflowSql.ToInt(head.Rows(0)("BillState")))
                     ' A stored state of NULL is read as -1, so it never matches a computed
                     ' state and always triggers a recalculation. Billing state is compared
                     ' only for the Order role; a predecessor is checked on fulfilment alone.
@@ -154,9 +154,9 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
                         ' document then run the recalculation one after the other. The
                         ' recalculated OrderState replaces the one read from the header.
                         Using tx As SqlTransaction = cn.BeginTransaction(IsolationLevel.ReadCommitted)
-                            VelratoOrderWorkflowSql.LockDocument(cn, tx, sheetId, fatoraId)
+                            SilaOrderWorkflowSql.LockDocument(cn, tx, sheetId, fatoraId)
                             Dim st As SilaOrderStateResult =
-                                VelratoOrderStateService.Recalculate(cn, tx, sheetId, fatoraId)
+                                SilaOrderStateService.Recalculate(cn, tx, sheetId, fatoraId)
                             tx.Commit()
                             result.OrderState = st.OrderState
                         End Using
@@ -164,9 +164,9 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
                     ' The count is read only for book type 13 and only when dbo.TblRfqSupplier
                     ' exists. Otherwise RfqSupplierCount keeps its default.
                     If book.BookType = 13 AndAlso
-                       VelratoOrderWorkflowSql.ToInt(VelratoOrderWorkflowSql.Scalar(cn, Nothing,
+                       SilaOrderWorkflowSql.ToInt(SilaOrderWorkflowSql.Scalar(cn, Nothing,
                            "SELECT CASE WHEN OBJECT_ID(N'dbo.TblRfqSupplier',N'U') IS NULL THEN 0 ELSE 1 END")) = 1 Then
-                        result.RfqSupplierCount = VelratoOrderWorkflowSql.ToInt(VelratoOrderWorkflowSql.Scalar(cn, Nothing,
+                        result.RfqSupplierCount = SilaOrderWorkflowSql.ToInt(SilaOrderWorkflowSql.Scalar(cn, Nothing,
                             "SELECT COUNT(*) FROM dbo.TblRfqSupplier WHERE RfqDocType=@d AND RfqFatoraID=@f AND Del=0",
                             "@d", sheetId, "@f", fatoraId))
                     End If
@@ -209,18 +209,18 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
         Dim result As New List(Of SilaLinkedDocument)
         ' When the link schema is not ready, an empty list is returned instead of a query
         ' error.
-        If Not VelratoDocumentLinkService.SchemaReady(connection, Nothing) Then Return result
-        Dim table As DataTable = VelratoOrderWorkflowSql.Query(connection, Nothing, sql,
+        If Not SilaDocumentLinkService.SchemaReady(connection, Nothing) Then Return result
+        Dim table As DataTable = SilaOrderWorkflowSql.Query(connection, Nothing, sql,
             "@d", sheetId, "@f", fatoraId)
         For Each row As DataRow In table.Rows
             Dim doc As New SilaLinkedDocument With {
-                .SheetID = VelratoOrderWorkflowSql.ToLong(row("SheetID")),
-                .FatoraID = VelratoOrderWorkflowSql.ToLong(row("FatoraID")),
-                .BookType = VelratoOrderWorkflowSql.ToInt(row("BookType")),
-                .Kind = CType(VelratoOrderWorkflowSql.ToInt(row("LinkKind")), SilaDocumentLinkKind),
+                .SheetID = SilaOrderWorkflowSql.ToLong(row("SheetID")),
+                .FatoraID = SilaOrderWorkflowSql.ToLong(row("FatoraID")),
+                .BookType = SilaOrderWorkflowSql.ToInt(row("BookType")),
+                .Kind = CType(SilaOrderWorkflowSql.ToInt(row("LinkKind")), SilaDocumentLinkKind),
                 .SheetName = Convert.ToString(row("SheetName"), CultureInfo.InvariantCulture).Trim(),
                 .DocumentNo = Convert.ToString(row("DocumentNo"), CultureInfo.InvariantCulture).Trim(),
-                .Pending = VelratoOrderWorkflowSql.ToInt(row("DocumentWait")) = 1}
+                .Pending = SilaOrderWorkflowSql.ToInt(row("DocumentWait")) = 1}
             ' A NULL DocumentDate leaves the property at its default. Other dates are cut to
             ' the day.
             If Not IsDBNull(row("DocumentDate")) Then doc.DocumentDate = Convert.ToDateTime(row("DocumentDate"), CultureInfo.InvariantCulture).Date
@@ -246,11 +246,11 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
                 Dim result As SilaOrderStateResult
                 Select Case command
                     Case "confirm"
-                        result = VelratoOrderStateService.Confirm(cn, tx, sheetId, fatoraId, actor, canExecute)
+                        result = SilaOrderStateService.Confirm(cn, tx, sheetId, fatoraId, actor, canExecute)
                     Case "close"
-                        result = VelratoOrderStateService.Close(cn, tx, sheetId, fatoraId, actor, canExecute)
+                        result = SilaOrderStateService.Close(cn, tx, sheetId, fatoraId, actor, canExecute)
                     Case "reopen"
-                        result = VelratoOrderStateService.Reopen(cn, tx, sheetId, fatoraId, actor, canExecute)
+                        result = SilaOrderStateService.Reopen(cn, tx, sheetId, fatoraId, actor, canExecute)
                     Case Else
                         ' An unknown command throws before anything is written. Disposing the
                         ' uncommitted transaction discards it.
@@ -308,7 +308,7 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
                         Dim woNote As String = String.Empty
                         Try
                             tx.Save("OrderWorkOrder")
-                            Dim workOrderId As Long = VelratoOrderWorkOrderService.EnsureForOrder(cn, tx, sheetId, fatoraId, actor)
+                            Dim workOrderId As Long = SilaOrderWorkOrderService.EnsureForOrder(cn, tx, sheetId, fatoraId, actor)
                             If workOrderId > 0 Then
                                 woNote = "أُنشئ أمر عمل مرتبط رقم [ " & workOrderId.ToString(CultureInfo.InvariantCulture) & " ] بانتظار تسجيل الإنتاج."
                                 VelratoOrderDocumentFactory.WriteHistory(cn, tx, sheetId, fatoraId, actor, "إنشاء أمر عمل",
@@ -407,7 +407,7 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
                 "LEFT JOIN dbo.TblTree tr ON tr.TreeID=o.TreeID " &
                 "ORDER BY o.DocumentDate DESC,o.FatoraID DESC"
 
-            Dim result As DataTable = VelratoOrderWorkflowSql.Query(cn, Nothing, sql,
+            Dim result As DataTable = SilaOrderWorkflowSql.Query(cn, Nothing, sql,
                 "@from", If(filter.FromDate.HasValue, CType(filter.FromDate.Value.Date, Object), DBNull.Value),
                 "@to", If(filter.ToDate.HasValue, CType(filter.ToDate.Value.Date.AddDays(1), Object), DBNull.Value),
                 "@state", filter.OrderState, "@branch", filter.BranchID,
@@ -420,10 +420,10 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
             result.Columns.Add("LateDays", GetType(Integer))
             Dim today As Date = Date.Today
             For Each row As DataRow In result.Rows
-                Dim fulfilState As SilaOrderProgressState = CType(VelratoOrderWorkflowSql.ToInt(row("FulfilState")), SilaOrderProgressState)
-                Dim billState As SilaOrderProgressState = CType(VelratoOrderWorkflowSql.ToInt(row("BillState")), SilaOrderProgressState)
-                Dim state As SilaOrderState = CType(VelratoOrderWorkflowSql.ToInt(row("OrderState")), SilaOrderState)
-                Dim purchase As Boolean = VelratoOrderWorkflowSql.ToInt(row("BookType")) = 18
+                Dim fulfilState As SilaOrderProgressState = CType(SilaOrderWorkflowSql.ToInt(row("FulfilState")), SilaOrderProgressState)
+                Dim billState As SilaOrderProgressState = CType(SilaOrderWorkflowSql.ToInt(row("BillState")), SilaOrderProgressState)
+                Dim state As SilaOrderState = CType(SilaOrderWorkflowSql.ToInt(row("OrderState")), SilaOrderState)
+                Dim purchase As Boolean = SilaOrderWorkflowSql.ToInt(row("BookType")) = 18
                 row("FulfilCaption") = (If(purchase, "الاستلام: ", "التسليم: ")) & StateCaption(fulfilState)
                 row("BillCaption") = StateCaption(billState, True)
                 row("StateCaption") = OrderStateCaption(state)
@@ -501,7 +501,7 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
             ' The connection string is trimmed so that strings differing only in surrounding
             ' spaces share cache entries.
             If gallalor Then gallalorColumns = ReadGallalorItemColumns(connectionString.Trim(), cn)
-            Dim result As DataTable = VelratoOrderWorkflowSql.Query(cn, Nothing,
+            Dim result As DataTable = SilaOrderWorkflowSql.Query(cn, Nothing,
                 BuildTrackingLinesSql(scopeTypes, filter, probe, includeValues, gallalorColumns),
                 "@from", If(filter.FromDate.HasValue, CType(filter.FromDate.Value.Date, Object), DBNull.Value),
                 "@to", If(filter.ToDate.HasValue, CType(filter.ToDate.Value.Date.AddDays(1), Object), DBNull.Value),
@@ -518,13 +518,13 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
     Private Shared Function TrackingColumnProbe(connection As SqlConnection) As TrackingProbe
         ' COL_LENGTH returns NULL for a missing column. The probe runs on every load and is
         ' not cached.
-        Dim table As DataTable = VelratoOrderWorkflowSql.Query(connection, Nothing,
+        Dim table As DataTable = SilaOrderWorkflowSql.Query(connection, Nothing,
             "SELECT CASE WHEN COL_LENGTH(N'dbo.TblFatora',N'BranchID') IS NULL THEN 0 ELSE 1 END AS HasBranch," &
             "CASE WHEN COL_LENGTH(N'dbo.TblFatora',N'EstelamType') IS NULL THEN 0 ELSE 1 END AS HasEstelamType")
         Dim probe As New TrackingProbe
         If table.Rows.Count > 0 Then
-            probe.HasBranch = VelratoOrderWorkflowSql.ToInt(table.Rows(0)("HasBranch")) = 1
-            probe.HasEstelamType = VelratoOrderWorkflowSql.ToInt(table.Rows(0)("HasEstelamType")) = 1
+            probe.HasBranch = SilaOrderWorkflowSql.ToInt(table.Rows(0)("HasBranch")) = 1
+            probe.HasEstelamType = SilaOrderWorkflowSql.ToInt(table.Rows(0)("HasEstelamType")) = 1
         End If
         Return probe
     End Function
@@ -559,7 +559,7 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
             "FROM dbo.TblFatora f JOIN books b ON b.SheetID=f.DocumentType WHERE " & String.Join(" AND ", conditions.ToArray()) & "), " &
             "lines AS (SELECT h.DocumentType,h.FatoraID,h.IDNumber,ISNULL(h.ItemID,0) AS ItemID,ISNULL(h.ItemName,N'') AS ItemName," &
             "ISNULL(h.UnitID,0) AS UnitID,CONVERT(decimal(18,3),ISNULL(NULLIF(h.UnitKmia,0),1)) AS UnitFactor," &
-            "ISNULL(h.StoreID,0) AS StoreID,ISNULL(h.Sar,0) AS Sar," & VelratoOrderFulfilmentService.BaseQtySql("h") & " AS Qty," &
+            "ISNULL(h.StoreID,0) AS StoreID,ISNULL(h.Sar,0) AS Sar," & SilaOrderFulfilmentService.BaseQtySql("h") & " AS Qty," &
             "CONVERT(decimal(21,6),ISNULL(h.Sar,0)/ISNULL(NULLIF(h.UnitKmia,0),1)) AS Price,h.ExpectedDate " &
             "FROM dbo.TblFatoraHaraka h JOIN ord o ON o.SheetID=h.DocumentType AND o.FatoraID=h.FatoraID " &
             "WHERE ISNULL(h.ItemID,0)<>0 AND ISNULL(h.IsEntajRow,0)=0), " &
@@ -704,11 +704,11 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
         ' adding the same key twice to the HashSet leaves one entry.
         If unprobed.Count > 0 Then
             Dim probeSql As String = String.Join(",", unprobed.Select(Function(column) "CASE WHEN COL_LENGTH(N'dbo.TblItem',N'" & column & "') IS NULL THEN 0 ELSE 1 END AS [Has_" & column & "]").ToArray())
-            Dim probe As DataTable = VelratoOrderWorkflowSql.Query(connection, Nothing, "SELECT " & probeSql)
+            Dim probe As DataTable = SilaOrderWorkflowSql.Query(connection, Nothing, "SELECT " & probeSql)
             If probe.Rows.Count > 0 Then
                 SyncLock GallalorProbeSync
                     For Each column As String In unprobed
-                        If VelratoOrderWorkflowSql.ToInt(probe.Rows(0)("Has_" & column)) = 1 Then
+                        If SilaOrderWorkflowSql.ToInt(probe.Rows(0)("Has_" & column)) = 1 Then
                             available.Add(column)
                             GallalorProbePositive.Add(connectionString & "|" & column)
                         End If
@@ -731,16 +731,16 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
             Dim kham1 As Decimal = GallalorLineValue(row, "ItemKham1Wazn")
             Dim kham2 As Decimal = GallalorLineValue(row, "ItemKham2Wazn")
             Dim kham3 As Decimal = GallalorLineValue(row, "ItemKham3Wazn")
-            Dim ordered As Decimal = VelratoOrderWorkflowSql.ToDec(row("OrderedBase"))
-            Dim produced As Decimal = VelratoOrderWorkflowSql.ToDec(row("ProducedBase"))
-            Dim remaining As Decimal = VelratoOrderWorkflowSql.ToDec(row("RemainingToProduceBase"))
+            Dim ordered As Decimal = SilaOrderWorkflowSql.ToDec(row("OrderedBase"))
+            Dim produced As Decimal = SilaOrderWorkflowSql.ToDec(row("ProducedBase"))
+            Dim remaining As Decimal = SilaOrderWorkflowSql.ToDec(row("RemainingToProduceBase"))
             ' TotalMasaha is the item's ItemMasaha times the ordered base quantity, rounded to
             ' 3 places; for example 2.5 × 40 = 100.000.
             row("TotalMasaha") = Decimal.Round(masaha * ordered, 3)
             ' MetrSar is the line Price divided by ItemMasaha, with a zero area treated as 1;
             ' for example 50 / 2.5 = 20.000. It is NULL when values are hidden.
             row("MetrSar") = If(includeValues,
-                CObj(Decimal.Round(VelratoOrderWorkflowSql.ToDec(row("Price")) / If(masaha = 0D, 1D, masaha), 3)), DBNull.Value)
+                CObj(Decimal.Round(SilaOrderWorkflowSql.ToDec(row("Price")) / If(masaha = 0D, 1D, masaha), 3)), DBNull.Value)
             row("OrderedTons") = VelratoOrderProductionTrackingService.Tons(kham1, kham2, kham3, masaha, ordered)
             row("ProducedTons") = VelratoOrderProductionTrackingService.Tons(kham1, kham2, kham3, masaha, produced)
             row("RemainingTons") = VelratoOrderProductionTrackingService.Tons(kham1, kham2, kham3, masaha, remaining)
@@ -823,7 +823,7 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
                 "FROM dbo.TblFatora p JOIN books b ON b.SheetID=p.DocumentType " &
                 "WHERE ISNULL(p.Del,0)<>1 AND ISNULL(p.DocumentWait,0)=1), " &
                 "lines AS (SELECT h.DocumentType,h.FatoraID,COUNT(*) AS LineCount," &
-                "SUM(" & VelratoOrderFulfilmentService.BaseQtySql("h") & ") AS TotalQty," &
+                "SUM(" & SilaOrderFulfilmentService.BaseQtySql("h") & ") AS TotalQty," &
                 "MIN(ISNULL(h.StoreID,0)) AS StoreID FROM dbo.TblFatoraHaraka h " &
                 "JOIN perms k ON k.SheetID=h.DocumentType AND k.FatoraID=h.FatoraID " &
                 "WHERE ISNULL(h.ItemID,0)<>0 AND ISNULL(h.IsEntajRow,0)=0 " &
@@ -845,13 +845,13 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
                 "WHERE EXISTS(SELECT 1 FROM dbo.TblDocumentLink k3 JOIN dbo.TblSheet os3 ON os3.SheetID=k3.SourceDocType AND os3.DocumentType IN (17,18) " &
                 "WHERE k3.LinkKind IN (1,4) AND k3.Del=0 AND k3.TargetDocType=k.SheetID AND k3.TargetFatoraID=k.FatoraID) " &
                 "ORDER BY k.DocumentDate,k.FatoraID"
-            Dim result As DataTable = VelratoOrderWorkflowSql.Query(cn, Nothing, sql, "@user", userNo)
+            Dim result As DataTable = SilaOrderWorkflowSql.Query(cn, Nothing, sql, "@user", userNo)
             result.Columns.Add("TypeCaption", GetType(String))
             For Each row As DataRow In result.Rows
                 ' A permit with any produce link from an order is captioned as a production
                 ' receipt, whatever its book type.
-                row("TypeCaption") = If(VelratoOrderWorkflowSql.ToInt(row("IsProduction")) = 1, "استلام إنتاج",
-                    VelratoDocumentTypeNames.ChainCaption(VelratoOrderWorkflowSql.ToInt(row("BookType"))))
+                row("TypeCaption") = If(SilaOrderWorkflowSql.ToInt(row("IsProduction")) = 1, "استلام إنتاج",
+                    SilaDocumentTypeNames.ChainCaption(SilaOrderWorkflowSql.ToInt(row("BookType"))))
             Next
             Return result
         End Using
@@ -895,7 +895,7 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
                 "f.DocumentDate,ISNULL(f.TreeID,0) AS TreeID,CONVERT(int,ISNULL(f.OrderState,0)) AS OrderState,b.SheetName,b.BookType,b.BillingPolicy " &
                 "FROM dbo.TblFatora f JOIN books b ON b.SheetID=f.DocumentType " &
                 "WHERE ISNULL(f.Del,0)<>1 AND CONVERT(int,ISNULL(f.OrderState,0))=1), " &
-                "lines AS (SELECT h.DocumentType,h.FatoraID,h.IDNumber," & VelratoOrderFulfilmentService.BaseQtySql("h") & " AS Qty," &
+                "lines AS (SELECT h.DocumentType,h.FatoraID,h.IDNumber," & SilaOrderFulfilmentService.BaseQtySql("h") & " AS Qty," &
                 "CONVERT(decimal(21,6),ISNULL(h.Sar,0)/ISNULL(NULLIF(h.UnitKmia,0),1)) AS Price " &
                 "FROM dbo.TblFatoraHaraka h JOIN ord o ON o.SheetID=h.DocumentType AND o.FatoraID=h.FatoraID " &
                 "WHERE ISNULL(h.ItemID,0)<>0 AND ISNULL(h.IsEntajRow,0)=0), " &
@@ -925,12 +925,12 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
                 "LEFT JOIN dbo.TblTree tr ON tr.TreeID=o.TreeID " &
                 "WHERE CASE o.BillingPolicy WHEN 2 THEN ISNULL(a.RemainingOrderedQty,0) WHEN 3 THEN CASE WHEN ISNULL(a.RemainingOrderedQty,0)>ISNULL(a.RemainingReceivedQty,0) THEN ISNULL(a.RemainingOrderedQty,0) ELSE ISNULL(a.RemainingReceivedQty,0) END ELSE ISNULL(a.RemainingReceivedQty,0) END>0 " &
                 "ORDER BY o.DocumentDate,o.FatoraID"
-            Dim result As DataTable = VelratoOrderWorkflowSql.Query(cn, Nothing, sql, "@user", userNo)
+            Dim result As DataTable = SilaOrderWorkflowSql.Query(cn, Nothing, sql, "@user", userNo)
             result.Columns.Add("TypeCaption", GetType(String))
             For Each row As DataRow In result.Rows
                 ' The caption here is the plain book name, not the chain caption used by the
                 ' permit queue.
-                row("TypeCaption") = VelratoDocumentTypeNames.Name(VelratoOrderWorkflowSql.ToInt(row("BookType")))
+                row("TypeCaption") = SilaDocumentTypeNames.Name(SilaOrderWorkflowSql.ToInt(row("BookType")))
             Next
             Return result
         End Using
@@ -972,7 +972,7 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
             ' When TblGarmetraAmal or its OrderFatoraID column is missing, a constant row with id 0
             ' and an empty name stands in, so the SQL still compiles and the columns still
             ' exist.
-            If VelratoOrderWorkflowSql.ToInt(VelratoOrderWorkflowSql.Scalar(cn, Nothing,
+            If SilaOrderWorkflowSql.ToInt(SilaOrderWorkflowSql.Scalar(cn, Nothing,
                 "SELECT CASE WHEN OBJECT_ID(N'dbo.TblGarmetraAmal',N'U') IS NULL OR COL_LENGTH(N'dbo.TblGarmetraAmal',N'OrderFatoraID') IS NULL THEN 0 ELSE 1 END")) <> 1 Then
                 workOrderApply = "OUTER APPLY (SELECT CONVERT(bigint,0) AS GarmetraAmalID,CONVERT(nvarchar(200),N'') AS GarmetraAmalName) w "
             End If
@@ -986,7 +986,7 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
                 "FROM dbo.TblFatora f JOIN books b ON b.SheetID=f.DocumentType " &
                 "WHERE ISNULL(f.Del,0)<>1 AND CONVERT(int,ISNULL(f.OrderState,0))=1), " &
                 "lines AS (SELECT h.DocumentType,h.FatoraID,h.IDNumber,ISNULL(h.ItemName,N'') AS ItemName," &
-                VelratoOrderFulfilmentService.BaseQtySql("h") & " AS Qty,h.ExpectedDate " &
+                SilaOrderFulfilmentService.BaseQtySql("h") & " AS Qty,h.ExpectedDate " &
                 "FROM dbo.TblFatoraHaraka h JOIN ord o ON o.SheetID=h.DocumentType AND o.FatoraID=h.FatoraID " &
                 "WHERE ISNULL(h.ItemID,0)<>0 AND ISNULL(h.IsEntajRow,0)=0 AND EXISTS(SELECT 1 FROM dbo.TblItem i WHERE i.ItemID=h.ItemID AND i.ItemType=3)), " &
                 "prog AS (SELECT k.SourceDocType,k.SourceFatoraID,k.SourceLineID," &
@@ -1005,7 +1005,7 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
                 "LEFT JOIN dbo.TblTree tr ON tr.TreeID=o.TreeID " & workOrderApply &
                 "WHERE CASE WHEN l.Qty-ISNULL(p.Registered,0)>0 THEN l.Qty-ISNULL(p.Registered,0) ELSE 0 END>0 " &
                 "ORDER BY o.DocumentDate,o.FatoraID,l.IDNumber"
-            Return VelratoOrderWorkflowSql.Query(cn, Nothing, sql, "@user", userNo)
+            Return SilaOrderWorkflowSql.Query(cn, Nothing, sql, "@user", userNo)
         End Using
     End Function
 

@@ -87,12 +87,12 @@ Public NotInheritable Class VelratoOrderWorkflowSettings
     ''' </summary>
     Public Shared Function Read(connection As SqlClient.SqlConnection,
                                 transaction As SqlClient.SqlTransaction) As SilaOrderWorkflowSettingsSnapshot
-        VelratoOrderWorkflowSql.RequireOpen(connection, transaction)
+        SilaOrderWorkflowSql.RequireOpen(connection, transaction)
         ' Fields are filled one by one on this instance; the catch below returns a new Off()
         ' instead, so partly read values are dropped.
         Dim offState = SilaOrderWorkflowSettingsSnapshot.Off()
         Try
-            Using command = VelratoOrderWorkflowSql.NewCommand(connection, transaction, SettingsSql)
+            Using command = SilaOrderWorkflowSql.NewCommand(connection, transaction, SettingsSql)
                 Using reader = command.ExecuteReader()
                     If reader.Read() Then
                         offState.SchemaReady = Convert.ToInt32(reader("SchemaReady"), Globalization.CultureInfo.InvariantCulture) = 1
@@ -178,12 +178,12 @@ Public NotInheritable Class VelratoOrderWorkflowSettings
     Public Shared Function PermitInvoiceBook(connection As SqlClient.SqlConnection,
                                              transaction As SqlClient.SqlTransaction,
                                              invoiceType As Integer) As Long
-        VelratoOrderWorkflowSql.RequireOpen(connection, transaction)
+        SilaOrderWorkflowSql.RequireOpen(connection, transaction)
         ' Only 2 (receipt) and 1 (issue) have a setting; any other type gives 0.
         If invoiceType <> 2 AndAlso invoiceType <> 1 Then Return 0L
-        Dim dt = VelratoOrderWorkflowSql.Query(connection, transaction, PermitInvoiceBooksSql)
+        Dim dt = SilaOrderWorkflowSql.Query(connection, transaction, PermitInvoiceBooksSql)
         If dt.Rows.Count = 0 Then Return 0L
-        Return Math.Max(0L, VelratoOrderWorkflowSql.ToLong(dt.Rows(0)(If(invoiceType = 2, "ReceiptBook", "IssueBook"))))
+        Return Math.Max(0L, SilaOrderWorkflowSql.ToLong(dt.Rows(0)(If(invoiceType = 2, "ReceiptBook", "IssueBook"))))
     End Function
 
     Public Shared Function PermitInvoiceSettingCaption(invoiceType As Integer) As String
@@ -276,11 +276,11 @@ Public NotInheritable Class VelratoOrderWorkflowSettings
     Public Shared Function ReadBook(connection As SqlClient.SqlConnection,
                                     transaction As SqlClient.SqlTransaction,
                                     sheetId As Long) As SilaOrderWorkflowBook
-        VelratoOrderWorkflowSql.RequireOpen(connection, transaction)
+        SilaOrderWorkflowSql.RequireOpen(connection, transaction)
         Dim book As New SilaOrderWorkflowBook() With {.SheetID = sheetId}
         ' A non-positive id returns Exists=False without touching the database.
         If sheetId <= 0L Then Return book
-        Using command = VelratoOrderWorkflowSql.NewCommand(connection, transaction, BookSql)
+        Using command = SilaOrderWorkflowSql.NewCommand(connection, transaction, BookSql)
             command.Parameters.Add("@sheet", SqlDbType.BigInt).Value = CObj(sheetId)
             Using reader = command.ExecuteReader()
                 If reader.Read() Then
@@ -378,7 +378,7 @@ Public NotInheritable Class VelratoOrderWorkflowSettings
         Try
             ' A Nothing result or a host exception becomes an empty string, which makes callers
             ' return Off() or their fallback.
-            Return If(VelratoOrderWorkflowHost.CurrentConnectionString(), String.Empty).Trim()
+            Return If(SilaOrderWorkflowHost.CurrentConnectionString(), String.Empty).Trim()
         Catch
             Return String.Empty
         End Try

@@ -62,14 +62,14 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
         Public Property Role As SilaOrderWorkflowGroupRole
         Public Property RoleCaption As String
             Get
-                Return VelratoOrderWorkflowRoleCatalog.Caption(Role)
+                Return SilaOrderWorkflowRoleCatalog.Caption(Role)
             End Get
             Set(value As String)
-                Dim roles() As SilaOrderWorkflowGroupRole = VelratoOrderWorkflowRoleCatalog.Choices
+                Dim roles() As SilaOrderWorkflowGroupRole = SilaOrderWorkflowRoleCatalog.Choices
                 For index As Integer = 0 To roles.Length - 1
                     ' The caption is compared after trimming, using ordinal comparison. An unknown
                     ' caption or null leaves Role unchanged.
-                    If String.Equals(VelratoOrderWorkflowRoleCatalog.Caption(roles(index)), If(value, String.Empty).Trim(), StringComparison.Ordinal) Then
+                    If String.Equals(SilaOrderWorkflowRoleCatalog.Caption(roles(index)), If(value, String.Empty).Trim(), StringComparison.Ordinal) Then
                         Role = roles(index)
                         Exit For
                     End If
@@ -197,7 +197,7 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
         Dim stockStopped As Boolean = stockAware AndAlso ToInt(existing("StopStock")) <> 0
         ' Books already in the workflow, and stock-stopping 15/16 books, are listed but unticked
         ' by default.
-        plan.Books.Add(New BookPlan With {.Purchases = purchases, .DocumentType = type, .TypeName = VelratoDocumentTypeNames.Name(type), .SheetID = ToLong(existing("SheetID")), .Name = Convert.ToString(existing("SheetName"), CultureInfo.InvariantCulture).Trim, .Action = If(inWorkflow, BookAction.Exists, BookAction.Mark), .Include = Not inWorkflow AndAlso Not stockStopped})
+        plan.Books.Add(New BookPlan With {.Purchases = purchases, .DocumentType = type, .TypeName = SilaDocumentTypeNames.Name(type), .SheetID = ToLong(existing("SheetID")), .Name = Convert.ToString(existing("SheetName"), CultureInfo.InvariantCulture).Trim, .Action = If(inWorkflow, BookAction.Exists, BookAction.Mark), .Include = Not inWorkflow AndAlso Not stockStopped})
     End Sub
 
     Private Shared Sub AddPermitInvoiceBook(connection As SqlConnection, transaction As SqlTransaction, plan As SetupPlan, invoiceType As Integer)
@@ -361,7 +361,7 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
                     If invalid <> "" Then Throw New InvalidOperationException(permitInvoice.Name & ": " & invalid)
                     newValues("NumberPrefix") = fiscalPrefix : newValues("NumberPadding") = 5 : newValues("NextNumber") = 1L
                 End If
-                Dim clone As VelratoBookService.CloneResult = VelratoBookService.CloneBook(connection, transaction, permitInvoice.SourceSheetID, permitInvoice.Name, newValues, actor, includedGroups)
+                Dim clone As SilaBookService.CloneResult = SilaBookService.CloneBook(connection, transaction, permitInvoice.SourceSheetID, permitInvoice.Name, newValues, actor, includedGroups)
                 sheetID = clone.SheetID : result.BooksCreated.Add(clone.SheetName)
             ElseIf permitInvoice.Action = BookAction.UseExisting Then
                 MarkWorkflowBook(connection, transaction, permitInvoice, actor, includedGroups) : result.BooksMarked.Add(permitInvoice.Name)
@@ -388,7 +388,7 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
                     If invalid <> "" Then Throw New InvalidOperationException(productionBook.Name & ": " & invalid)
                     newValues("NumberPrefix") = fiscalPrefix : newValues("NumberPadding") = 5 : newValues("NextNumber") = 1L
                 End If
-                Dim clone As VelratoBookService.CloneResult = VelratoBookService.CloneBook(connection, transaction, productionBook.SourceSheetID, productionBook.Name, newValues, actor, includedGroups)
+                Dim clone As SilaBookService.CloneResult = SilaBookService.CloneBook(connection, transaction, productionBook.SourceSheetID, productionBook.Name, newValues, actor, includedGroups)
                 productionSheet = clone.SheetID : result.BooksCreated.Add(clone.SheetName)
             ElseIf productionBook.Action = BookAction.UseExisting Then
                 MarkWorkflowBook(connection, transaction, productionBook, actor, includedGroups) : result.BooksMarked.Add(productionBook.Name)
@@ -408,20 +408,20 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
         If presentGrantColumns.Count > 0 Then
             Dim modernPermissionsReady As Boolean = Convert.ToInt32(Scalar(connection, transaction, "SELECT CASE WHEN OBJECT_ID(N'dbo.TblSecurityPermission',N'U') IS NULL THEN 0 ELSE 1 END"), CultureInfo.InvariantCulture) = 1
             For Each group In plan.Groups.Where(Function(item) item.Include AndAlso item.GroupNo > 0L)
-                Dim contract As Dictionary(Of String, Integer?) = VelratoOrderWorkflowRoleCatalog.ColumnValues(group.Role)
+                Dim contract As Dictionary(Of String, Integer?) = SilaOrderWorkflowRoleCatalog.ColumnValues(group.Role)
                 ' Only columns with a non-null contract value are written; a null value leaves the
                 ' group's current setting unchanged.
                 Dim assignments As List(Of String) = presentGrantColumns.Where(Function(column) contract.ContainsKey(column) AndAlso contract(column).HasValue).Select(Function(column) column & "=" & contract(column).Value.ToString(CultureInfo.InvariantCulture)).ToList()
                 ' A group counts as granted, and has its permission rows cleaned, only when the
                 ' UPDATE hit exactly one TblSecurity row.
                 If assignments.Count > 0 AndAlso Exec(connection, transaction, "UPDATE dbo.TblSecurity SET " & String.Join(", ", assignments) & " WHERE GroupNo=@g", "@g", group.GroupNo) = 1 Then
-                    result.GroupsGranted.Add(group.GroupName & " (" & VelratoOrderWorkflowRoleCatalog.Caption(group.Role) & ")")
+                    result.GroupsGranted.Add(group.GroupName & " (" & SilaOrderWorkflowRoleCatalog.Caption(group.Role) & ")")
                     ' Remove explicit permission rows of single-column keys that
                     ' contradict the contract value.
                     If modernPermissionsReady Then
                         For Each owned In presentGrantColumns.Where(Function(item) contract.ContainsKey(item) AndAlso contract(item).HasValue)
                             Dim value As Integer = contract(owned).Value
-                            For Each keyDefinition In VelratoPermissionCatalog.All.Where(Function(item) item IsNot Nothing AndAlso item.LegacyFields IsNot Nothing AndAlso item.LegacyFields.Length = 1 AndAlso String.Equals(item.LegacyFields(0), owned, StringComparison.OrdinalIgnoreCase))
+                            For Each keyDefinition In SilaPermissionCatalog.All.Where(Function(item) item IsNot Nothing AndAlso item.LegacyFields IsNot Nothing AndAlso item.LegacyFields.Length = 1 AndAlso String.Equals(item.LegacyFields(0), owned, StringComparison.OrdinalIgnoreCase))
                                 ' Deletes rows whose IsAllowed is the opposite of the contract: a
                                 ' contract value of 0 removes allow rows (IsAllowed 1), and any
                                 ' other value removes deny rows (IsAllowed 0).
@@ -435,7 +435,7 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
                 Dim runtimePublicationReady As Boolean = Convert.ToInt32(Scalar(connection, transaction, "SELECT CASE WHEN OBJECT_ID(N'dbo.TblSecurityDataScope',N'U') IS NULL THEN 0 ELSE 1 END"), CultureInfo.InvariantCulture) = 1
                 ' The generation advances only when some group was granted and the default scope
                 ' row for the "CG" key is present with ProfileReady 0 and ScopeMode 1.
-                If runtimePublicationReady AndAlso Convert.ToInt32(Scalar(connection, transaction, "SELECT COUNT(*) FROM dbo.TblSecurityDataScope WHERE PrincipalType=1 AND PrincipalID=0 AND ResourceKey=@k AND ProfileReady=0 AND ScopeMode=1", "@k", VelratoPermissionPriorPolicy.StorageKey("CG", "", "")), CultureInfo.InvariantCulture) > 0 Then
+                If runtimePublicationReady AndAlso Convert.ToInt32(Scalar(connection, transaction, "SELECT COUNT(*) FROM dbo.TblSecurityDataScope WHERE PrincipalType=1 AND PrincipalID=0 AND ResourceKey=@k AND ProfileReady=0 AND ScopeMode=1", "@k", SilaPermissionPriorPolicy.StorageKey("CG", "", "")), CultureInfo.InvariantCulture) > 0 Then
                     VelratoPermissionPriorPolicyStore.AdvanceGeneration(connection, transaction)
                 End If
             End If
@@ -453,7 +453,7 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
     Private Shared Sub GrantStorekeeperPermitApproval(connection As SqlConnection, transaction As SqlTransaction, group As GroupPlan, actor As Long, result As SetupResult)
         ' Needs all four security tables plus the default scope row for the "CO" key; otherwise
         ' the group is listed as pending.
-        If Convert.ToInt32(Scalar(connection, transaction, "SELECT CASE WHEN OBJECT_ID(N'dbo.TblSecurityPermission',N'U') IS NULL OR OBJECT_ID(N'dbo.TblSecurityDataScope',N'U') IS NULL OR OBJECT_ID(N'dbo.TblSecurityAudit',N'U') IS NULL OR OBJECT_ID(N'dbo.TblSecurityMigrationState',N'U') IS NULL OR NOT EXISTS(SELECT 1 FROM dbo.TblSecurityDataScope WHERE PrincipalType=1 AND PrincipalID=0 AND ResourceKey=@k) THEN 0 ELSE 1 END", "@k", VelratoPermissionPriorPolicy.StorageKey("CO", "", "")), CultureInfo.InvariantCulture) <> 1 Then
+        If Convert.ToInt32(Scalar(connection, transaction, "SELECT CASE WHEN OBJECT_ID(N'dbo.TblSecurityPermission',N'U') IS NULL OR OBJECT_ID(N'dbo.TblSecurityDataScope',N'U') IS NULL OR OBJECT_ID(N'dbo.TblSecurityAudit',N'U') IS NULL OR OBJECT_ID(N'dbo.TblSecurityMigrationState',N'U') IS NULL OR NOT EXISTS(SELECT 1 FROM dbo.TblSecurityDataScope WHERE PrincipalType=1 AND PrincipalID=0 AND ResourceKey=@k) THEN 0 ELSE 1 END", "@k", SilaPermissionPriorPolicy.StorageKey("CO", "", "")), CultureInfo.InvariantCulture) <> 1 Then
             ' Without the permission tables and a default scope the approval is
             ' left to be granted by hand.
             result.PermitApprovalPending.Add(group.GroupName)
@@ -472,7 +472,7 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
         Dim scopes As New Dictionary(Of String, SilaPermissionDataScope)(StringComparer.OrdinalIgnoreCase)
         Dim versions As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
         For Each resourceKey In inventoryGrants
-            For Each definition In VelratoPermissionCatalog.ResourceDefinitions(resourceKey)
+            For Each definition In SilaPermissionCatalog.ResourceDefinitions(resourceKey)
                 resources.Add(definition.PermissionKey)
                 If current.EditorAllowedKeys.Contains(definition.PermissionKey) Then grants.Add(definition.PermissionKey)
             Next
@@ -489,7 +489,7 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
         ' role profile is saved.
         Dim compatibilitySnapshot As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
         ' The snapshot is taken before SaveRoleManaged and written back after it.
-        Dim compatibilityColumns As List(Of String) = VelratoPermissionCatalog.DerivedLegacyColumns.Where(Function(column) ColumnExists(connection, transaction, "TblSecurity", column)).ToList()
+        Dim compatibilityColumns As List(Of String) = SilaPermissionCatalog.DerivedLegacyColumns.Where(Function(column) ColumnExists(connection, transaction, "TblSecurity", column)).ToList()
         If ColumnExists(connection, transaction, "TblSecurity", "ShowAllDocument") Then compatibilityColumns.Add("ShowAllDocument")
         If compatibilityColumns.Count > 0 Then
             ' The names were checked by ColumnExists; bracket them anyway.

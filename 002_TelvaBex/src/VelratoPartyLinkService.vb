@@ -49,7 +49,7 @@ Public NotInheritable Class VelratoPartyLinkService
     Public Shared Function Active() As Boolean
         Try
             If OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing Then Return False
-            Return VelratoSubLedgerDisplay.IsEnabledCached() AndAlso SchemaReady(OBJ.SQLconn.ConnectionString)
+            Return SilaSubLedgerDisplay.IsEnabledCached() AndAlso SchemaReady(OBJ.SQLconn.ConnectionString)
         Catch
             Return False
         End Try
@@ -60,7 +60,7 @@ Public NotInheritable Class VelratoPartyLinkService
         Try
             Dim value As Long
             ' A missing user becomes "" and a non-numeric one fails TryParse. Both cases end at 0.
-            If Long.TryParse(If(VelratoExecutionUserContext.Current.User, "").Trim(), NumberStyles.Integer, CultureInfo.InvariantCulture, value) Then Return value
+            If Long.TryParse(If(SilaExecutionUserContext.Current.User, "").Trim(), NumberStyles.Integer, CultureInfo.InvariantCulture, value) Then Return value
         Catch
         End Try
         Return 0
@@ -177,7 +177,7 @@ Public NotInheritable Class VelratoPartyLinkService
     ''' </summary>
     Public Shared Function SubLedgerHiddenCardItems() As HashSet(Of String)
         If Not Active() Then Return New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
-        Return SubLedgerHiddenCardItems(True, VelratoSubLedgerControlService.LoadControls(OBJ.SQLconn.ConnectionString))
+        Return SubLedgerHiddenCardItems(True, SilaSubLedgerControlService.LoadControls(OBJ.SQLconn.ConnectionString))
     End Function
 
     Public Shared Function SubLedgerHiddenCardItems(enabled As Boolean, controls As IEnumerable(Of SilaSubLedgerControl)) As HashSet(Of String)
@@ -189,7 +189,7 @@ Public NotInheritable Class VelratoPartyLinkService
             {"BarCustomer", "BarSupplier", "BarEmployee", "BarMandob", "BarOtherMaden", "BarOtherDaen"},
             StringComparer.OrdinalIgnoreCase)
         For Each c In controls
-            Dim item = VelratoSubLedgerControlService.PartyTypePermission(c.PartyType)
+            Dim item = SilaSubLedgerControlService.PartyTypePermission(c.PartyType)
             If relevantTypes.Contains(item) Then result.Add(item)
         Next
         Return result
@@ -242,7 +242,7 @@ Public NotInheritable Class VelratoPartyLinkService
         result.Columns.Add("PartyTypeCaption", GetType(String))
         For Each row In result.Rows.Cast(Of DataRow)().ToList()
             Dim normalizedType = Convert.ToString(row("PartyType"), CultureInfo.InvariantCulture)
-            row("PartyTypeCaption") = VelratoSubLedgerControlService.PartyTypeCaption(normalizedType)
+            row("PartyTypeCaption") = SilaSubLedgerControlService.PartyTypeCaption(normalizedType)
         Next
         Return result
     End Function
@@ -332,7 +332,7 @@ Public NotInheritable Class VelratoPartyLinkService
     Public Shared Function EligibleControls(scope As VelratoSubLedgerPickScope, role As VelratoSubLedgerPickRole, typeHint As String) As List(Of SilaSubLedgerControl)
         Dim result As New List(Of SilaSubLedgerControl)
         If scope Is Nothing OrElse Not scope.Enabled Then Return result
-        Dim normalized = VelratoSubLedgerControlService.NormalizePartyType(typeHint)
+        Dim normalized = SilaSubLedgerControlService.NormalizePartyType(typeHint)
         For Each item In scope.Controls
             ' Implicit controls are never offered for manual choice.
             If scope.ImplicitControlIds.Contains(item.TreeID) Then Continue For
@@ -361,7 +361,7 @@ Public NotInheritable Class VelratoPartyLinkService
         ' list for this role and scope.
         If link.ControlTreeID > 0 Then Return controls.Any(Function(c) c.TreeID = link.ControlTreeID)
         ' An unregistered link, where ControlTreeID is 0, falls back to the type permission check.
-        Return VelratoSubLedgerPickPolicy.CanPickType(VelratoSubLedgerControlService.PartyTypePermission(link.PartyType))
+        Return VelratoSubLedgerPickPolicy.CanPickType(SilaSubLedgerControlService.PartyTypePermission(link.PartyType))
     End Function
 
     Public Shared Function DecidePick(cs As String, partyID As Long, scope As VelratoSubLedgerPickScope,
@@ -372,7 +372,7 @@ Public NotInheritable Class VelratoPartyLinkService
             decision.Message = "الأستاذ المساعد غير مفعّل أو بطاقة الجهة غير جاهزة."
             Return decision
         End If
-        Dim hint = VelratoSubLedgerControlService.NormalizePartyType(typeHint)
+        Dim hint = SilaSubLedgerControlService.NormalizePartyType(typeHint)
         Dim controls = EligibleControls(scope, role, hint)
         Dim links = GetLinks(cs, partyID, False).
             Where(Function(l) LinkIsAppropriate(l, controls, role, hint, chosenControlID)).ToList()
@@ -438,7 +438,7 @@ Public NotInheritable Class VelratoPartyLinkService
                                               searchWords As IEnumerable(Of String),
                                               limited As Boolean,
                                               chosenControlID As Long) As String
-        Dim kind = VelratoSubLedgerControlService.NormalizePartyType(typeHint)
+        Dim kind = SilaSubLedgerControlService.NormalizePartyType(typeHint)
         ' The type is embedded as a literal, so single quotes are doubled.
         Dim typeFilter = If(kind = "", "", " AND l.PartyType=N'" & kind.Replace("'", "''") & "'")
         Dim sql = "SELECT " & If(limited, "TOP(20) ", "") &
@@ -503,14 +503,14 @@ Public NotInheritable Class VelratoPartyLinkService
         If connection Is Nothing OrElse tx Is Nothing OrElse tx.Connection IsNot connection Then
             Throw New ArgumentException("يلزم سياق معاملة لإنشاء الحساب التحليلي.")
         End If
-        If partyID <= 0 OrElse controlTreeID <= 0 Then Throw New VelratoPartyLinkException("PARTY_ARGUMENT", "اختر بطاقة الجهة والحساب الإجمالي.")
+        If partyID <= 0 OrElse controlTreeID <= 0 Then Throw New SilaPartyLinkException("PARTY_ARGUMENT", "اختر بطاقة الجهة والحساب الإجمالي.")
 
         ' The flag is re-read inside the transaction because it may have changed since the user
         ' picked. HOLDLOCK keeps the setting row stable until commit. A missing row gives Nothing,
         ' which converts to 0 and is treated as disabled.
         Using checkProg As New SqlCommand("SELECT TOP(1) ISNULL(UseSubLedger,0) FROM dbo.TblProgSetting WITH(HOLDLOCK) WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber", connection, tx)
             If Convert.ToInt32(checkProg.ExecuteScalar(), CultureInfo.InvariantCulture) <> 1 Then
-                Throw New VelratoPartyLinkException("SUBLEDGER_DISABLED", "الأستاذ المساعد غير مفعّل الآن؛ أعد اختيار الحساب.")
+                Throw New SilaPartyLinkException("SUBLEDGER_DISABLED", "الأستاذ المساعد غير مفعّل الآن؛ أعد اختيار الحساب.")
             End If
         End Using
 
@@ -524,9 +524,9 @@ Public NotInheritable Class VelratoPartyLinkService
         Using cmd As New SqlCommand("SELECT TOP(1) PartyName FROM dbo.TblParty WITH (UPDLOCK,HOLDLOCK) WHERE PartyID=@party AND Del=0", connection, tx)
             cmd.Parameters.Add("@party", SqlDbType.BigInt).Value = partyID
             Dim value = cmd.ExecuteScalar()
-            If value Is Nothing OrElse IsDBNull(value) Then Throw New VelratoPartyLinkException("PARTY_MISSING", "بطاقة الجهة لم تعد موجودة؛ أعد اختيارها.")
+            If value Is Nothing OrElse IsDBNull(value) Then Throw New SilaPartyLinkException("PARTY_MISSING", "بطاقة الجهة لم تعد موجودة؛ أعد اختيارها.")
             partyName = Convert.ToString(value, CultureInfo.InvariantCulture).Trim()
-            If partyName.Length = 0 Then Throw New VelratoPartyLinkException("PARTY_NAME", "بطاقة الجهة بلا اسم.")
+            If partyName.Length = 0 Then Throw New SilaPartyLinkException("PARTY_NAME", "بطاقة الجهة بلا اسم.")
         End Using
 
         Dim controlType As String
@@ -536,15 +536,15 @@ Public NotInheritable Class VelratoPartyLinkService
                 "WHERE c.TreeID=@control AND ISNULL(c.Del,0)=0", connection, tx)
             cmd.Parameters.Add("@control", SqlDbType.BigInt).Value = controlTreeID
             Dim value = cmd.ExecuteScalar()
-            If value Is Nothing OrElse IsDBNull(value) Then Throw New VelratoPartyLinkException("CONTROL_NOT_ELIGIBLE", "الحساب المختار ليس حسابًا إجماليًا مسجلًا في «إعداد الأستاذ المساعد».")
-            controlType = VelratoSubLedgerControlService.NormalizePartyType(Convert.ToString(value, CultureInfo.InvariantCulture))
+            If value Is Nothing OrElse IsDBNull(value) Then Throw New SilaPartyLinkException("CONTROL_NOT_ELIGIBLE", "الحساب المختار ليس حسابًا إجماليًا مسجلًا في «إعداد الأستاذ المساعد».")
+            controlType = SilaSubLedgerControlService.NormalizePartyType(Convert.ToString(value, CultureInfo.InvariantCulture))
         End Using
-        If controlType = "" Then Throw New VelratoPartyLinkException("CONTROL_NOT_ELIGIBLE", "نوع الحساب الإجمالي غير محدد.")
+        If controlType = "" Then Throw New SilaPartyLinkException("CONTROL_NOT_ELIGIBLE", "نوع الحساب الإجمالي غير محدد.")
 
-        Dim expectedType = VelratoSubLedgerControlService.NormalizePartyType(partyType)
+        Dim expectedType = SilaSubLedgerControlService.NormalizePartyType(partyType)
         ' An empty movement type skips this check, so any registered control type is accepted.
         If expectedType <> "" AndAlso expectedType <> controlType Then
-            Throw New VelratoPartyLinkException("CONTROL_TYPE", "الحساب الإجمالي من نوع مختلف عن نوع الحركة.")
+            Throw New SilaPartyLinkException("CONTROL_TYPE", "الحساب الإجمالي من نوع مختلف عن نوع الحركة.")
         End If
 
         ' Reusing an existing current leaf for the same party, type and control makes repeated
@@ -560,7 +560,7 @@ Public NotInheritable Class VelratoPartyLinkService
         Using cmd As New SqlCommand("SELECT TOP(1) CONVERT(nvarchar(100),TreeNum), TreeType, ISNULL(TreeLevel,0) FROM dbo.TblTree WITH (UPDLOCK,HOLDLOCK) WHERE TreeID=@control AND ISNULL(Del,0)<>1", connection, tx)
             cmd.Parameters.Add("@control", SqlDbType.BigInt).Value = controlTreeID
             Using reader = cmd.ExecuteReader()
-                If Not reader.Read() Then Throw New VelratoPartyLinkException("CONTROL_NOT_ELIGIBLE", "الحساب الإجمالي غير موجود في دليل الحسابات.")
+                If Not reader.Read() Then Throw New SilaPartyLinkException("CONTROL_NOT_ELIGIBLE", "الحساب الإجمالي غير موجود في دليل الحسابات.")
                 parentNumber = Convert.ToString(reader(0), CultureInfo.InvariantCulture)
                 profile = If(reader.IsDBNull(1), "", Convert.ToString(reader(1), CultureInfo.InvariantCulture))
                 parentLevel = Convert.ToInt64(reader(2), CultureInfo.InvariantCulture)
@@ -568,7 +568,7 @@ Public NotInheritable Class VelratoPartyLinkService
         End Using
 
         Dim parentParent = VelratoTreeImportProfile.CheckParentById(connection, tx, controlTreeID)
-        If parentParent <> "" Then Throw New VelratoPartyLinkException("PARENT_REFUSED", parentParent)
+        If parentParent <> "" Then Throw New SilaPartyLinkException("PARENT_REFUSED", parentParent)
 
         Dim treeType As Long = 0
         Dim defaultCurrency As Long = 0
@@ -594,12 +594,12 @@ Public NotInheritable Class VelratoPartyLinkService
         ' The number is rejected if it is malformed or already taken, even though it was generated
         ' under the numbering lock.
         If Not VelratoTreeImportProfile.IsValidNumber(number.TreeNum) OrElse VelratoTreeImportProfile.NumberExists(connection, tx, number.TreeNum) Then
-            Throw New VelratoPartyLinkException("NUMBER_CONFLICT", "رقم الحساب التحليلي الجديد غير صالح أو مكرر: " & number.TreeNum)
+            Throw New SilaPartyLinkException("NUMBER_CONFLICT", "رقم الحساب التحليلي الجديد غير صالح أو مكرر: " & number.TreeNum)
         End If
         Dim columns = VelratoTreeImportProfile.ExistingColumns(connection, tx)
         Dim treeID = VelratoTreeImportProfile.InsertAccountCore(
             connection, tx, columns, controlTreeID, parentLevel + 1, number, partyName, profile, defaultCurrency, user, Nothing, 0)
-        If treeID <= 0 Then Throw New VelratoPartyLinkException("LEAF_INSERT", "لم يُنشأ الحساب التحليلي.")
+        If treeID <= 0 Then Throw New SilaPartyLinkException("LEAF_INSERT", "لم يُنشأ الحساب التحليلي.")
         InsertLink(connection, tx, partyID, treeID, controlTreeID, controlType, user)
 
         ' Final check inside the transaction: the new leaf must sit directly under the control and
@@ -612,7 +612,7 @@ Public NotInheritable Class VelratoPartyLinkService
             cmd.Parameters.Add("@control", SqlDbType.BigInt).Value = controlTreeID
             cmd.Parameters.Add("@party", SqlDbType.BigInt).Value = partyID
             If Convert.ToInt32(cmd.ExecuteScalar(), CultureInfo.InvariantCulture) <> 1 Then
-                Throw New VelratoPartyLinkException("LINK_VERIFY", "تعذر التحقق من الحساب التحليلي الجديد ورابطه.")
+                Throw New SilaPartyLinkException("LINK_VERIFY", "تعذر التحقق من الحساب التحليلي الجديد ورابطه.")
             End If
         End Using
 
@@ -729,7 +729,7 @@ Public NotInheritable Class VelratoPartyLinkService
         ' Account ownership never moves between parties. A non-deleted link to another party stops
         ' the save here.
         If existingParty > 0 AndAlso existingParty <> partyID Then
-            Throw New VelratoPartyLinkException("LEAF_OWNED", "الحساب مرتبط بالبطاقة «" & existingPartyName & "»؛ ملكية الحساب لا تُنقل.")
+            Throw New SilaPartyLinkException("LEAF_OWNED", "الحساب مرتبط بالبطاقة «" & existingPartyName & "»؛ ملكية الحساب لا تُنقل.")
         End If
 
         ' The control is recomputed from the tree on every call. It is 0 when no registered

@@ -162,7 +162,7 @@ Public NotInheritable Class VelratoPermissionBookSelection
         Dim fallback = String.Empty
         Dim fallbackKey = String.Empty
         Dim found = False
-        For Each definition In VelratoPermissionCatalog.FindByLegacyField(fieldName)
+        For Each definition In SilaPermissionCatalog.FindByLegacyField(fieldName)
             ' Only visible, non-container Access definitions count, and only if their resource has
             ' book types.
             If definition Is Nothing OrElse definition.IsContainer OrElse definition.Hidden _

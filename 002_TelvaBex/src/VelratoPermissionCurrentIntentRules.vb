@@ -29,7 +29,7 @@ Friend NotInheritable Class VelratoPermissionCurrentIntentRules
         End If
         Dim scope As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         For Each key As String In requestedKeys
-            Dim definition = VelratoPermissionCatalog.Find(key)
+            Dim definition = SilaPermissionCatalog.Find(key)
             ' The ordinal comparison rejects any key whose case differs from the catalog
             ' entry, even when Find resolves it.
             If definition Is Nothing OrElse
@@ -43,7 +43,7 @@ Friend NotInheritable Class VelratoPermissionCurrentIntentRules
         ' catalogueWide is False and throws when it is True.
         If scope.Count = 0 OrElse
            (catalogueWide AndAlso
-            Not scope.SetEquals(VelratoPermissionCatalog.All.Select(Function(item) item.PermissionKey))) Then
+            Not scope.SetEquals(SilaPermissionCatalog.All.Select(Function(item) item.PermissionKey))) Then
             Throw New InvalidOperationException("PERMISSION_PRIOR_CURRENT_INTENT_KEY_SET")
         End If
         Return scope

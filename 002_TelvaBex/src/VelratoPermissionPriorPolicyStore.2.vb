@@ -41,13 +41,13 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
         Dim userInstance As String = "administrator", modeState As Object = Nothing
         Dim bookGeneration As New System.Text.StringBuilder()
         Using command As New SqlCommand(sql.ToString(), connection, transaction)
-            command.Parameters.Add("@company", SqlDbType.NVarChar, 180).Value = VelratoPermissionPriorPolicy.StorageKey("CO", String.Empty, String.Empty)
-            command.Parameters.Add("@generation", SqlDbType.NVarChar, 180).Value = VelratoPermissionPriorPolicy.StorageKey("CG", String.Empty, String.Empty)
+            command.Parameters.Add("@company", SqlDbType.NVarChar, 180).Value = SilaPermissionPriorPolicy.StorageKey("CO", String.Empty, String.Empty)
+            command.Parameters.Add("@generation", SqlDbType.NVarChar, 180).Value = SilaPermissionPriorPolicy.StorageKey("CG", String.Empty, String.Empty)
             command.Parameters.Add("@version", SqlDbType.Int).Value = 2
             If userNo > 0L Then command.Parameters.Add("@user", SqlDbType.BigInt).Value = userNo
             Using reader = command.ExecuteReader()
                 While reader.Read()
-                    Dim record = VelratoPermissionPriorPolicy.Parse(reader.GetString(0), reader.GetString(1), 1, 0L, reader.GetInt32(2))
+                    Dim record = SilaPermissionPriorPolicy.Parse(reader.GetString(0), reader.GetString(1), 1, 0L, reader.GetInt32(2))
                     If record.Kind = "CO" Then company = record Else generation = record
                 End While
                 ' The company and generation records must both exist and agree on field "c".
@@ -221,8 +221,8 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                                 If(record.Fields.ContainsKey("key"), record.Fields("key"), String.Empty))
         Dim user = If(record.Kind = "CG", String.Empty,
                       If(record.Fields.ContainsKey("u"), record.Fields("u"), record.Fields("r")))
-        Dim key = VelratoPermissionPriorPolicy.StorageKey(record.Kind, subjectOrGroup, user)
-        Dim payload = VelratoPermissionPriorPolicy.Format(record, principalType, principalID)
+        Dim key = SilaPermissionPriorPolicy.StorageKey(record.Kind, subjectOrGroup, user)
+        Dim payload = SilaPermissionPriorPolicy.Format(record, principalType, principalID)
         Dim sql As String = If(expectedRevision = 0,
                                "DECLARE @changed TABLE(Revision int NOT NULL); IF EXISTS(SELECT 1 FROM dbo.TblSecurityDataScope WITH(UPDLOCK,HOLDLOCK) WHERE PrincipalType=@type AND PrincipalID=@id AND ResourceKey=@key) THROW 50001,'PERMISSION_PRIOR_STALE_RECORD',1; " &
                                "INSERT dbo.TblSecurityDataScope(PrincipalType,PrincipalID,ResourceKey,ScopeMode,ProfileReady,ProfileVersion,LegacyCompat,UpdatedBy) " &
@@ -262,7 +262,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
             Throw Invalid("MEMBERSHIP_SNAPSHOT")
         End If
         Dim seeded = IndexMetadata(ReadTable(connection, transaction, SeededTable))
-        Dim company = RequireRecord(seeded, 1, 0L, VelratoPermissionPriorPolicy.StorageKey("CO", String.Empty, String.Empty))
+        Dim company = RequireRecord(seeded, 1, 0L, SilaPermissionPriorPolicy.StorageKey("CO", String.Empty, String.Empty))
         Dim facts As New VelratoPriorPolicyEvidence() With {.PolicyVersion = 1, .BoundSubjectUserNo = snapshot.UserNo,
                                                          .OldSchemaReadyAndMigrated = company.Fields("old") = "1"}
         For Each role In snapshot.Roles
@@ -270,7 +270,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
             Dim roleKey = roleInstance.ToString("N")
             ' Role records are keyed by the role's instance guid, so records written for an
             ' earlier instance of the same GroupNo are not matched.
-            Dim roleFacts = RequireRecord(seeded, 1, role.GroupNo, VelratoPermissionPriorPolicy.StorageKey("RH", String.Empty, roleKey))
+            Dim roleFacts = RequireRecord(seeded, 1, role.GroupNo, SilaPermissionPriorPolicy.StorageKey("RH", String.Empty, roleKey))
             facts.RoleFacts.Add(New SilaPriorPolicyRoleFacts() With {.GroupNo = role.GroupNo,
                                                                      .PriorHasAnyGrantOrScopeRow = roleFacts.Fields("pc") = "1",
                                                                      .HistoricalScreenAudit = roleFacts.Fields("ps") = "1"})
@@ -279,7 +279,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
         For Each row In ReadTable(connection, transaction, "TblUserPermissionOverride").AsEnumerable().
                 Where(Function(candidate) Convert.ToInt64(candidate("UserNo"), Globalization.CultureInfo.InvariantCulture) = snapshot.UserNo)
             Dim key = Convert.ToString(row("PermissionKey"), Globalization.CultureInfo.InvariantCulture).ToLowerInvariant()
-            Dim definition = VelratoPermissionCatalog.Find(key)
+            Dim definition = SilaPermissionCatalog.Find(key)
             ' Rows are skipped when the key is unknown to the catalog, when Effect is not 1, or
             ' when audit columns are NULL.
             If definition Is Nothing OrElse Not String.Equals(key, definition.PermissionKey, StringComparison.OrdinalIgnoreCase) OrElse
@@ -289,14 +289,14 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
             ' The UK record is preferred and UC is the fallback, both stored under principal type
             ' 2 for this user.
             seeded.TryGetValue(IndexPrefix(2, snapshot.UserNo) &
-                               VelratoPermissionPriorPolicy.StorageKey("UK", key, stamp.UserInstance.ToString("N")), record)
+                               SilaPermissionPriorPolicy.StorageKey("UK", key, stamp.UserInstance.ToString("N")), record)
             If record Is Nothing Then seeded.TryGetValue(IndexPrefix(2, snapshot.UserNo) &
-                               VelratoPermissionPriorPolicy.StorageKey("UC", key, stamp.UserInstance.ToString("N")), record)
+                               SilaPermissionPriorPolicy.StorageKey("UC", key, stamp.UserInstance.ToString("N")), record)
             ' A key counts only when the record is eligible and the witness recomputed from the
             ' current override row matches the stored one. A changed UpdatedAt, UpdatedBy or
             ' instance guid therefore drops the key.
             If record IsNot Nothing AndAlso record.Fields("eligible") = "1" AndAlso
-               VelratoPermissionPriorPolicy.EffectWitness(
+               SilaPermissionPriorPolicy.EffectWitness(
                     stamp.CompanyInstance, stamp.UserInstance, key, SilaPermissionEffect.Allow,
                     DirectCast(row("UpdatedAt"), DateTime), Convert.ToInt64(row("UpdatedBy"), Globalization.CultureInfo.InvariantCulture)) = record.Fields("witness") Then
                 ' The catalog's spelling of the key is stored, not the lowercased row value.

@@ -13,16 +13,16 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                                           instance As String,
                                           records As IDictionary(Of String, SilaPermissionPriorMetadata))
         Dim rolePeople =
-            RequireRecord(records, 1, role.GroupNo, VelratoPermissionPriorPolicy.StorageKey("RH", String.Empty, instance))
+            RequireRecord(records, 1, role.GroupNo, SilaPermissionPriorPolicy.StorageKey("RH", String.Empty, instance))
         role.LegacyShowAllDocuments = rolePeople.Fields("all") = "1"
         role.SavedByScreen = False
         For Each saved In role.Profiles
-            Dim definition = VelratoPermissionCatalog.ResourceDefinitions(saved.Key).FirstOrDefault()
+            Dim definition = SilaPermissionCatalog.ResourceDefinitions(saved.Key).FirstOrDefault()
             If definition Is Nothing Then Continue For
             Dim action As SilaPermissionPriorMetadata = Nothing
             If records.TryGetValue(
                    IndexPrefix(1, role.GroupNo) &
-                   VelratoPermissionPriorPolicy.StorageKey("AC", definition.ResourceKey, instance),
+                   SilaPermissionPriorPolicy.StorageKey("AC", definition.ResourceKey, instance),
                    action) Then
                 ' The "sem" field must parse as an invariant integer, or loading throws.
                 saved.Value.ActionContractVersion = Integer.Parse(action.Fields("sem"), CultureInfo.InvariantCulture)
@@ -37,9 +37,9 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
             ValidateReplacement(records, role.GroupNo, instance)
         If reviewedRoleResources IsNot Nothing Then _
             role.LegacyShowAllDocuments = reviewedRoleResources.Fields("all") = "1"
-        For Each definition In VelratoPermissionCatalog.All
+        For Each definition In SilaPermissionCatalog.All
             Dim key = definition.PermissionKey.ToLowerInvariant()
-            Dim basis = VelratoPermissionCatalog.CapacityBasisKey(definition).ToLowerInvariant()
+            Dim basis = SilaPermissionCatalog.CapacityBasisKey(definition).ToLowerInvariant()
             Dim current As SilaPermissionPriorMetadata = Nothing
             Dim profile As SilaRoleResourceProfile = Nothing
             ' When the capacity basis equals the permission key, a single lookup avoids checking
@@ -57,14 +57,14 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                    profile.Ready Then
                     records.TryGetValue(
                         IndexPrefix(1, role.GroupNo) &
-                        VelratoPermissionPriorPolicy.StorageKey("RF", priorKey, instance),
+                        SilaPermissionPriorPolicy.StorageKey("RF", priorKey, instance),
                         current)
                 Else
                     If reviewedRoleResources IsNot Nothing Then
                         Dim reviewed As SilaPermissionPriorMetadata = Nothing
                         records.TryGetValue(
                             IndexPrefix(1, role.GroupNo) &
-                            VelratoPermissionPriorPolicy.StorageKey("RA", priorKey, instance),
+                            SilaPermissionPriorPolicy.StorageKey("RA", priorKey, instance),
                             reviewed)
                         If reviewed IsNot Nothing Then
                             ' An RA record must name the current replacement head's revision in
@@ -81,7 +81,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                     End If
                     records.TryGetValue(
                         IndexPrefix(1, role.GroupNo) &
-                        VelratoPermissionPriorPolicy.StorageKey("LC", priorKey, instance),
+                        SilaPermissionPriorPolicy.StorageKey("LC", priorKey, instance),
                         current)
                 End If
             Next
@@ -90,21 +90,21 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
             ' left from the loop is used here and may be Nothing.
             If records.TryGetValue(
                    IndexPrefix(1, role.GroupNo) &
-                   VelratoPermissionPriorPolicy.StorageKey("FK", key, instance),
+                   SilaPermissionPriorPolicy.StorageKey("FK", key, instance),
                    keyOnly) AndAlso VelratoPermissionCurrentIntentRules.IsActive(keyOnly, profile) Then _
                 current = keyOnly
             Dim historyKey As SilaPermissionPriorMetadata = Nothing
             If records.TryGetValue(
                    IndexPrefix(1, role.GroupNo) &
-                   VelratoPermissionPriorPolicy.StorageKey("RK", key, instance),
+                   SilaPermissionPriorPolicy.StorageKey("RK", key, instance),
                    historyKey) Then
                 ' An RK record is ignored for mixed definitions with a ready profile. It wins only
                 ' for key-only role definitions without a ready profile. Any other combination is
                 ' a conflict.
                 If profile IsNot Nothing AndAlso profile.Ready AndAlso
-                   VelratoPermissionCatalog.IsMixedResourceKeyOnlyDefinition(definition) Then
+                   SilaPermissionCatalog.IsMixedResourceKeyOnlyDefinition(definition) Then
                     historyKey = Nothing
-                ElseIf VelratoPermissionCatalog.IsKeyOnlyRoleDefinition(definition) AndAlso
+                ElseIf SilaPermissionCatalog.IsKeyOnlyRoleDefinition(definition) AndAlso
                        (profile Is Nothing OrElse Not profile.Ready) Then
                     current = historyKey
                     role.ReplacementKeys.Add(definition.PermissionKey)
@@ -115,7 +115,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
             ' For late-column definitions without a ready profile, live legacy capacity is used
             ' when there is no record or when the record is an LC with d0=0 and d1=1.
             If historyKey Is Nothing AndAlso
-               VelratoPermissionCatalog.IsLateColumnDefinition(definition) AndAlso
+               SilaPermissionCatalog.IsLateColumnDefinition(definition) AndAlso
                (profile Is Nothing OrElse Not profile.Ready) AndAlso
                (current Is Nothing OrElse
                 (StringComparer.Ordinal.Equals(current.Kind, "LC") AndAlso
@@ -150,9 +150,9 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
         Dim stamp = ReadRoleEditStamp(connection, transaction, groupNo)
         Dim records = IndexMetadata(ReadTable(connection, transaction, SeededTable))
         ' The editor record is stored under group 0 and must exist.
-        Dim editor = RequireRecord(records, 1, 0, VelratoPermissionPriorPolicy.StorageKey("CO", "", ""))
+        Dim editor = RequireRecord(records, 1, 0, SilaPermissionPriorPolicy.StorageKey("CO", "", ""))
         Dim rolePeople = RequireRecord(records, 1, groupNo,
-            VelratoPermissionPriorPolicy.StorageKey("RH", String.Empty, stamp.RoleInstance.ToString("N")))
+            SilaPermissionPriorPolicy.StorageKey("RH", String.Empty, stamp.RoleInstance.ToString("N")))
         Dim role As New SilaRoleSnapshot With {
             .GroupNo = groupNo,
             .Grants = New HashSet(Of String)(result.Grants, StringComparer.OrdinalIgnoreCase)
@@ -186,8 +186,8 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
             shadowOnly = Convert.ToString(command.ExecuteScalar(), CultureInfo.InvariantCulture).IndexOf("[ShadowOnly]", StringComparison.OrdinalIgnoreCase) < 0
         End Using
         Dim roleInput = role.ToInput()
-        For Each definition In VelratoPermissionCatalog.All
-            If VelratoRoleResourceAuthorization.RoleActionForEditor(
+        For Each definition In SilaPermissionCatalog.All
+            If SilaRoleResourceAuthorization.RoleActionForEditor(
                    roleInput,
                    definition,
                    shadowOnly,
@@ -223,7 +223,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
         Dim result _
             As New Dictionary(Of String, SilaPermissionRoleKeyEditState)(StringComparer.OrdinalIgnoreCase)
         For Each definition In
-            VelratoPermissionCatalog.All.Where(Function(item) VelratoPermissionCatalog.IsKeyOnlyRoleDefinition(item))
+            SilaPermissionCatalog.All.Where(Function(item) SilaPermissionCatalog.IsKeyOnlyRoleDefinition(item))
             Dim editKey = definition.PermissionKey
             ' Clone copies only the schema, so the fingerprint covers only the rows imported
             ' below.
@@ -236,16 +236,16 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
             Next
             Dim editedScopes = dataScopes.Clone()
             Dim managedScope As New HashSet(Of String)(StringComparer.Ordinal) From {
-                VelratoPermissionPriorPolicy.StorageKey("LC", editKey, instance),
-                VelratoPermissionPriorPolicy.StorageKey("RA", editKey, instance),
-                VelratoPermissionPriorPolicy.StorageKey("RK", editKey, instance),
-                VelratoPermissionPriorPolicy.StorageKey("LH", String.Empty, instance)
+                SilaPermissionPriorPolicy.StorageKey("LC", editKey, instance),
+                SilaPermissionPriorPolicy.StorageKey("RA", editKey, instance),
+                SilaPermissionPriorPolicy.StorageKey("RK", editKey, instance),
+                SilaPermissionPriorPolicy.StorageKey("LH", String.Empty, instance)
             }
             For Each row In
                 dataScopes.AsEnumerable().Where(
                     Function(item As DataRow) _
-                        StringComparer.Ordinal.Equals(VelratoPermissionPriorPolicy.Kind(item), "FK") AndAlso
-                        managedScope.Contains(VelratoPermissionPriorPolicy.StorageKey(item, 1, groupNo)))
+                        StringComparer.Ordinal.Equals(SilaPermissionPriorPolicy.Kind(item), "FK") AndAlso
+                        managedScope.Contains(SilaPermissionPriorPolicy.StorageKey(item, 1, groupNo)))
                 editedScopes.ImportRow(row)
             Next
             ' The witness is stored with whether the editor may change the key, so a later commit
@@ -282,7 +282,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
             ' captured state under the same key, and its current witness still equals the captured
             ' one.
             If Not managedKeys.Contains(item.Key) OrElse
-               Not VelratoPermissionCatalog.IsKeyOnlyRoleDefinition(VelratoPermissionCatalog.Find(item.Key)) OrElse
+               Not SilaPermissionCatalog.IsKeyOnlyRoleDefinition(SilaPermissionCatalog.Find(item.Key)) OrElse
                expectedStates Is Nothing OrElse
                Not expectedStates.TryGetValue(item.Key, expectedState) OrElse
                expectedState Is Nothing OrElse
@@ -298,13 +298,13 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
         Dim instance = expected.RoleInstance.ToString("N")
         Dim changedStorageKeys As New HashSet(Of String)(
             changes.Keys.Select(
-                Function(key) VelratoPermissionPriorPolicy.StorageKey("RK", key.ToLowerInvariant(), instance)),
+                Function(key) SilaPermissionPriorPolicy.StorageKey("RK", key.ToLowerInvariant(), instance)),
             StringComparer.Ordinal)
         For Each item In changes
             Dim key = item.Key.ToLowerInvariant()
             Dim prior As SilaPermissionPriorMetadata = Nothing
             scopesByKeyBefore.TryGetValue(
-                IndexPrefix(1, groupNo) & VelratoPermissionPriorPolicy.StorageKey("RK", key, instance), prior)
+                IndexPrefix(1, groupNo) & SilaPermissionPriorPolicy.StorageKey("RK", key, instance), prior)
             Dim previousRevision = If(prior Is Nothing, 0, prior.Revision)
             ' A missing RK record counts as revision 0, so the first write stores revision 1.
             ' Stopping at Integer.MaxValue keeps previousRevision + 1 from overflowing.
@@ -323,7 +323,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                 command.ExecuteNonQuery()
             End Using
             Dim record =
-                VelratoPermissionPriorPolicy.CreateRecord(
+                SilaPermissionPriorPolicy.CreateRecord(
                     "RK", 1, groupNo, previousRevision + 1,
                     Fields("r", instance, "c", expected.CompanyInstance.ToString("N"),
                            "key", key, "d0", Bit(item.Value), "d1", Bit(item.Value)))
@@ -333,10 +333,10 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
             ' formatted content exactly.
             Dim actual = RequireRecord(
                 IndexMetadata(ReadTable(connection, transaction, SeededTable)),
-                1, groupNo, VelratoPermissionPriorPolicy.StorageKey("RK", key, instance))
+                1, groupNo, SilaPermissionPriorPolicy.StorageKey("RK", key, instance))
             If actual.Revision <> record.Revision OrElse
-               VelratoPermissionPriorPolicy.Format(actual, 1, groupNo) <>
-               VelratoPermissionPriorPolicy.Format(record, 1, groupNo) Then _
+               SilaPermissionPriorPolicy.Format(actual, 1, groupNo) <>
+               SilaPermissionPriorPolicy.Format(record, 1, groupNo) Then _
                 Throw Invalid("KEY_ONLY_RESULT_CHANGED")
         Next
         Dim grantsAfter = ReadTable(connection, transaction, "TblSecurityPermission")
@@ -353,11 +353,11 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                                            CLng(row("GroupNo")) = groupNo AndAlso
                                            changes.Keys.Contains(CStr(row("PermissionKey")), StringComparer.OrdinalIgnoreCase)) OrElse
            FingerprintExcept(scopesBefore,
-                             Function(row) VelratoPermissionPriorPolicy.Kind(row) = "RK" AndAlso
-                                           changedStorageKeys.Contains(VelratoPermissionPriorPolicy.StorageKey(row, 1, groupNo))) <>
+                             Function(row) SilaPermissionPriorPolicy.Kind(row) = "RK" AndAlso
+                                           changedStorageKeys.Contains(SilaPermissionPriorPolicy.StorageKey(row, 1, groupNo))) <>
            FingerprintExcept(scopesAfter,
-                             Function(row) VelratoPermissionPriorPolicy.Kind(row) = "RK" AndAlso
-                                           changedStorageKeys.Contains(VelratoPermissionPriorPolicy.StorageKey(row, 1, groupNo))) Then
+                             Function(row) SilaPermissionPriorPolicy.Kind(row) = "RK" AndAlso
+                                           changedStorageKeys.Contains(SilaPermissionPriorPolicy.StorageKey(row, 1, groupNo))) Then
             Throw Invalid("KEY_ONLY_UNTOUCHED_STATE_CHANGED")
         End If
     End Sub
@@ -366,8 +366,8 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
         ' Tables without a PermissionKey column are fingerprinted whole.
         If table Is Nothing OrElse Not table.Columns.Contains("PermissionKey") Then Return FingerprintRows(table)
         Dim managedGrants =
-            VelratoPermissionCatalog.SeededActionKeys()
-        managedGrants.UnionWith(VelratoPermissionCatalog.LateBridgeKeys())
+            SilaPermissionCatalog.SeededActionKeys()
+        managedGrants.UnionWith(SilaPermissionCatalog.LateBridgeKeys())
         ' Seeded action keys and late bridge keys are compared trimmed and lowercased, and are
         ' left out of the fingerprint.
         Return FingerprintExcept(
@@ -411,22 +411,22 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                Not existingResources.Contains(resource) Then _
                 allowedScopes.Add(resource)
         Next
-        For Each definition In VelratoPermissionCatalog.All
+        For Each definition In SilaPermissionCatalog.All
             If reviewedResources.Contains(definition.ResourceKey) Then
                 Dim reviewedKey =
-                    VelratoPermissionPriorPolicy.StorageKey("RF", definition.PermissionKey, instance)
+                    SilaPermissionPriorPolicy.StorageKey("RF", definition.PermissionKey, instance)
                 ' An RF key is allowed only for reviewed resources that have no existing row under
                 ' that key.
                 If Not existingResources.Contains(reviewedKey) Then allowedScopes.Add(reviewedKey)
             End If
             If touchedKeys.Contains(definition.PermissionKey) AndAlso
-               VelratoPermissionCatalog.IsKeyOnlyRoleDefinition(definition) Then
+               SilaPermissionCatalog.IsKeyOnlyRoleDefinition(definition) Then
                 allowedScopes.Add(
-                    VelratoPermissionPriorPolicy.StorageKey("RK", definition.PermissionKey, instance))
+                    SilaPermissionPriorPolicy.StorageKey("RK", definition.PermissionKey, instance))
             End If
         Next
         For Each resource In actionResources
-            allowedScopes.Add(VelratoPermissionPriorPolicy.StorageKey("AC", resource, instance))
+            allowedScopes.Add(SilaPermissionPriorPolicy.StorageKey("AC", resource, instance))
         Next
         ' The witness is computed with the same allowed set that is returned, so both describe one
         ' snapshot.
@@ -452,9 +452,9 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                FingerprintExcept(
             ReadTable(connection, transaction, SeededTable),
             Function(row) _
-                VelratoPermissionPriorPolicy.Kind(row) = "FK" AndAlso
+                SilaPermissionPriorPolicy.Kind(row) = "FK" AndAlso
                 allowedMetadata.Contains(
-                    VelratoPermissionPriorPolicy.StorageKey(row, 1, groupNo)))
+                    SilaPermissionPriorPolicy.StorageKey(row, 1, groupNo)))
     End Function
 
     Friend Shared Function KeyOnlyResultWitness(connection As SqlConnection,
@@ -478,11 +478,11 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                FingerprintExcept(
             ReadTable(connection, transaction, SeededTable),
             Function(row) _
-                VelratoPermissionPriorPolicy.Kind(row) = "RK" AndAlso
+                SilaPermissionPriorPolicy.Kind(row) = "RK" AndAlso
                 changedKeys.Any(
                     Function(key) StringComparer.Ordinal.Equals(
-                        VelratoPermissionPriorPolicy.StorageKey(row, 1, groupNo),
-                        VelratoPermissionPriorPolicy.StorageKey("RK", key, expected.RoleInstance.ToString("N")))))
+                        SilaPermissionPriorPolicy.StorageKey(row, 1, groupNo),
+                        SilaPermissionPriorPolicy.StorageKey("RK", key, expected.RoleInstance.ToString("N")))))
     End Function
 
     ''' <summary>

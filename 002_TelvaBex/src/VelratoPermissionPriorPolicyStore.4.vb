@@ -23,7 +23,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
 metadata,
 1,
 groupNo,
-VelratoPermissionPriorPolicy.StorageKey("RK", change.Key, expected.RoleInstance.ToString("N")))
+SilaPermissionPriorPolicy.StorageKey("RK", change.Key, expected.RoleInstance.ToString("N")))
 
             ' Rows match on PrincipalID and the key ignoring case.
             Dim changed = permissions.AsEnumerable().Where(Function(r) Convert.ToInt64(r("PrincipalID"), Globalization.CultureInfo.InvariantCulture) = groupNo AndAlso

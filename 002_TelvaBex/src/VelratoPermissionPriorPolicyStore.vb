@@ -82,11 +82,11 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
             Dim isMember = roles.Contains(groupNo)
             If wasMember <> isMember Then
                 Dim roleRecord As SilaPermissionPriorMetadata = Nothing
-                metadata.TryGetValue(IndexPrefix(2, expected.UserNo) & VelratoPermissionPriorPolicy.StorageKey("MN", groupNo.ToString(CultureInfo.InvariantCulture), userText), roleRecord)
+                metadata.TryGetValue(IndexPrefix(2, expected.UserNo) & SilaPermissionPriorPolicy.StorageKey("MN", groupNo.ToString(CultureInfo.InvariantCulture), userText), roleRecord)
                 ' A missing record means revision 0. Example: stored revision 3 writes revision 4
                 ' and passes 3 as the expected previous revision.
                 Dim previousRoleRevision = If(roleRecord Is Nothing, 0, roleRecord.Revision)
-                WriteCurrentRecord(connection, transaction, 2, expected.UserNo, VelratoPermissionPriorPolicy.CreateRecord(
+                WriteCurrentRecord(connection, transaction, 2, expected.UserNo, SilaPermissionPriorPolicy.CreateRecord(
                     "MN", 2, expected.UserNo, previousRoleRevision + 1,
                     Fields("u", userText, "r", expected.AvailableRoleInstances(groupNo).ToString("N"), "c", companyText,
                         "group", groupNo.ToString(CultureInfo.InvariantCulture), "active", Bit(isMember))), previousRoleRevision)
@@ -100,7 +100,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
         If requestedEffects IsNot Nothing Then
             For Each item In requestedEffects.OrderBy(Function(candidate) candidate.Key, StringComparer.OrdinalIgnoreCase)
                 Dim exactKey = item.Key
-                Dim permission = VelratoPermissionCatalog.Find(exactKey)
+                Dim permission = SilaPermissionCatalog.Find(exactKey)
                 ' The catalog must return the same key, ignoring case. Otherwise the key is
                 ' treated as unmanaged.
                 If permission Is Nothing OrElse Not String.Equals(permission.PermissionKey, exactKey, StringComparison.OrdinalIgnoreCase) Then
@@ -177,14 +177,14 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
 
                 ' A changed/intentionally confirmed user key is durable user-edit write state.
                 Dim record As SilaPermissionPriorMetadata = Nothing
-                metadata.TryGetValue(IndexPrefix(2, expected.UserNo) & VelratoPermissionPriorPolicy.StorageKey("UK", key, userText), record)
+                metadata.TryGetValue(IndexPrefix(2, expected.UserNo) & SilaPermissionPriorPolicy.StorageKey("UK", key, userText), record)
                 Dim previousRevision = If(record Is Nothing, 0, record.Revision)
-                WriteCurrentRecord(connection, transaction, 2, expected.UserNo, VelratoPermissionPriorPolicy.CreateRecord(
+                WriteCurrentRecord(connection, transaction, 2, expected.UserNo, SilaPermissionPriorPolicy.CreateRecord(
                     "UK", 2, expected.UserNo, previousRevision + 1,
                     Fields("u", userText, "c", companyText, "key", key,
                         "eligible", Bit(item.Value = SilaPermissionEffect.Allow),
                         "origin", If(item.Value = SilaPermissionEffect.Allow, "Reviewed", "Withdrawn"),
-                        "witness", VelratoPermissionPriorPolicy.EffectWitness(
+                        "witness", SilaPermissionPriorPolicy.EffectWitness(
                             expected.CompanyInstance, expected.UserInstance, key, item.Value, updatedAt, updatedBy))),
                     previousRevision)
                 ' The audit remains inside this commit so operator traceability cannot diverge from the target state.
@@ -204,11 +204,11 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
         End If
 
         ' This user-profile head is the ordered witness of the committed role set and confirmed overrides.
-        Dim headRecord = RequireRecord(metadata, 2, expected.UserNo, VelratoPermissionPriorPolicy.StorageKey("UH", String.Empty, userText))
+        Dim headRecord = RequireRecord(metadata, 2, expected.UserNo, SilaPermissionPriorPolicy.StorageKey("UH", String.Empty, userText))
         ' The head revision is checked only after all the role and override statements have run,
         ' so a stale stamp throws with those writes still pending in the open transaction.
         If headRecord.Revision <> expected.Revision Then Throw Invalid("STALE_USER_EDIT")
-        WriteCurrentRecord(connection, transaction, 2, expected.UserNo, VelratoPermissionPriorPolicy.CreateRecord(
+        WriteCurrentRecord(connection, transaction, 2, expected.UserNo, SilaPermissionPriorPolicy.CreateRecord(
             "UH", 2, expected.UserNo, headRecord.Revision + 1,
             Fields("u", userText, "c", companyText, "captured", headRecord.Fields("captured"))), headRecord.Revision)
 
@@ -241,14 +241,14 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
             FirstOrDefault(Function(row) ReadLong(row, "GroupNo") = groupNo)
 
         Dim buffer = NewMetadataBuffer()
-        Dim mutations As New VelratoPermissionPriorCapture With {.MetadataBuffer = buffer}
+        Dim mutations As New SilaPermissionPriorCapture With {.MetadataBuffer = buffer}
         Dim roleText = expected.RoleInstance.ToString("N")
         ' Resources are deduplicated case-insensitively. Null or empty input writes nothing.
         For Each resource In If(resources, Enumerable.Empty(Of String)()).Distinct(StringComparer.OrdinalIgnoreCase)
-            VelratoPermissionPriorPolicy.RequireOrdinaryResource(resource)
+            SilaPermissionPriorPolicy.RequireOrdinaryResource(resource)
             Dim version As Integer = 0
             If semanticVersions IsNot Nothing Then semanticVersions.TryGetValue(resource, version)
-            Dim definitions = VelratoPermissionCatalog.ResourceDefinitions(resource).
+            Dim definitions = SilaPermissionCatalog.ResourceDefinitions(resource).
                 Where(Function(item) item.Actions.HasFlag(VelratoPermissionAction.Review)).ToList()
             ' A resource with no Review-capable definitions is rejected.
             If definitions.Count = 0 Then Throw Invalid("UNMANAGED_RESOURCE")
@@ -263,16 +263,16 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                 Dim headRecord As SilaPermissionPriorMetadata = Nothing
                 Dim capacityRecord As SilaPermissionPriorMetadata = Nothing
                 ' Fine replacement beats coarse capacity.
-                Dim capacityKey = VelratoPermissionCatalog.CapacityBasisKey(definition).ToLowerInvariant()
+                Dim capacityKey = SilaPermissionCatalog.CapacityBasisKey(definition).ToLowerInvariant()
                 ' Lookup order is RA for the exact key, then RA for the capacity basis key, then
                 ' LC for the exact key, then LC for the capacity basis key. An RA record always
                 ' wins over LC.
                 metadata.TryGetValue(IndexPrefix(1, groupNo) &
-                                     VelratoPermissionPriorPolicy.StorageKey("RA", permissionKey, roleText),
+                                     SilaPermissionPriorPolicy.StorageKey("RA", permissionKey, roleText),
                                      capacityRecord)
                 If capacityRecord Is Nothing AndAlso capacityKey <> permissionKey Then
                     metadata.TryGetValue(IndexPrefix(1, groupNo) &
-                                         VelratoPermissionPriorPolicy.StorageKey("RA", capacityKey, roleText),
+                                         SilaPermissionPriorPolicy.StorageKey("RA", capacityKey, roleText),
                                          capacityRecord)
                 End If
                 If capacityRecord IsNot Nothing Then
@@ -282,11 +282,11 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                     headRecord = capacityRecord
                 Else
                     metadata.TryGetValue(IndexPrefix(1, groupNo) &
-                                         VelratoPermissionPriorPolicy.StorageKey("LC", permissionKey, roleText),
+                                         SilaPermissionPriorPolicy.StorageKey("LC", permissionKey, roleText),
                                          headRecord)
                     If headRecord Is Nothing AndAlso capacityKey <> permissionKey Then
                         metadata.TryGetValue(IndexPrefix(1, groupNo) &
-                                             VelratoPermissionPriorPolicy.StorageKey("LC", capacityKey, roleText),
+                                             SilaPermissionPriorPolicy.StorageKey("LC", capacityKey, roleText),
                                              headRecord)
                     End If
                 End If
@@ -296,11 +296,11 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                 ' Pre-prior late columns carry no action witness; the legacy role tree remains historical belief for proofs
                 ' that still exist.
                 If capacityRecord Is Nothing AndAlso roleRow IsNot Nothing AndAlso
-                   VelratoPermissionCatalog.IsLateColumnDefinition(definition) AndAlso
+                   SilaPermissionCatalog.IsLateColumnDefinition(definition) AndAlso
                    (headRecord Is Nothing OrElse
                     (headRecord.Kind = "LC" AndAlso headRecord.Fields("d0") = "0" AndAlso headRecord.Fields("d1") = "1")) Then
-                    oldView0 = VelratoPermissionV2SchemaService.LegacyAllowed(roleRow, definition, False)
-                    oldView1 = VelratoPermissionV2SchemaService.LegacyAllowed(roleRow, definition, True)
+                    oldView0 = SilaPermissionV2SchemaService.LegacyAllowed(roleRow, definition, False)
+                    oldView1 = SilaPermissionV2SchemaService.LegacyAllowed(roleRow, definition, True)
                 End If
                 ' With an RA record, each old view survives only if some permission row's trimmed
                 ' Resource equals the capacity basis key.
@@ -308,11 +308,11 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                     ' Role edges travel in one atomic replacement; stale capacity witnesses must not regrant Apply.
                     Dim replacementEdge = currentPermissions.AsEnumerable().
                         Any(Function(row) ReadText(row, "Resource").Trim() =
-                                VelratoPermissionCatalog.CapacityBasisKey(definition))
+                                SilaPermissionCatalog.CapacityBasisKey(definition))
                     oldView0 = oldView0 AndAlso replacementEdge
                     oldView1 = oldView1 AndAlso replacementEdge
                 End If
-                InsertInitial(mutations, 1, groupNo, VelratoPermissionPriorPolicy.CreateRecord(
+                InsertInitial(mutations, 1, groupNo, SilaPermissionPriorPolicy.CreateRecord(
                     "RF", 1, groupNo, 1, Fields(
                         "r", roleText, "c", expected.CompanyInstance.ToString("N"),
                         "key", permissionKey, "d0", Bit(oldView0), "d1", Bit(oldView1))))
@@ -338,7 +338,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
     ''' </summary>
     Friend Shared Function CurrentNativeGeneration(ByVal connectionString As String,
                                                    ByVal userNo As Long) As String
-        VelratoPermissionPriorPolicy.RequireIntegratedNativeCallers()
+        SilaPermissionPriorPolicy.RequireIntegratedNativeCallers()
         If String.IsNullOrWhiteSpace(connectionString) OrElse userNo < 0 Then Throw Invalid("SOURCE_BINDING_UNAVAILABLE")
         Using connection = New SqlConnection(connectionString)
             connection.Open()
@@ -356,7 +356,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
     Friend Shared Function CurrentNativeGenerationWithin(ByVal connection As SqlConnection,
                                                          ByVal transaction As SqlTransaction,
                                                          ByVal userNo As Long) As String
-        VelratoPermissionPriorPolicy.RequireIntegratedNativeCallers()
+        SilaPermissionPriorPolicy.RequireIntegratedNativeCallers()
         Return CurrentNativeGenerationInTransaction(connection, transaction, userNo)
     End Function
 

@@ -104,7 +104,7 @@ Friend NotInheritable Class VelratoPermissionScopeDiskCache
     End Function
 
     Friend Shared Sub Save(ByVal seedKey As String, ByVal table As DataTable)
-        If VelratoReferenceMode.Active OrElse String.IsNullOrEmpty(seedKey) OrElse
+        If SilaReferenceMode.Active OrElse String.IsNullOrEmpty(seedKey) OrElse
            table Is Nothing OrElse Not VelratoStartupPerformanceSwitches.PermissionMemo Then Return
         Try
             Dim kinds = New Char(table.Columns.Count - 1) {}

@@ -176,7 +176,7 @@ Public NotInheritable Class VelratoPermissionActionContract
 
         ' The substitute must exist in the catalog and must itself be suppliable by the role.
         ' There is no further fallback chain.
-        Dim substitute = VelratoPermissionCatalog.Find(definition.ResourceKey & "." & substituteAction)
+        Dim substitute = SilaPermissionCatalog.Find(definition.ResourceKey & "." & substituteAction)
         Return If(substitute IsNot Nothing AndAlso CanSupply(role, substitute), substitute, Nothing)
     End Function
 
@@ -226,7 +226,7 @@ Public NotInheritable Class VelratoActionContractReviewIntent
            resourceKey <> resourceKey.Trim().ToLowerInvariant() Then
             Throw New ArgumentException("Canonical resource required", NameOf(resourceKey))
         End If
-        VelratoPermissionPriorPolicy.RequireOrdinaryResource(resourceKey)
+        SilaPermissionPriorPolicy.RequireOrdinaryResource(resourceKey)
 
         ' Only the current version 1 can be adopted. Version 2 is readable but cannot be reviewed
         ' into use here.
@@ -416,7 +416,7 @@ Public NotInheritable Class VelratoReceiptPrintRecordContext
 
         ' The resource key comes from the catalog entry for this receipt type's Print permission.
         ' An unknown receipt type fails.
-        Dim definition = VelratoPermissionCatalog.Find(VelratoPermissionCatalog.ReceiptPermissionKey(receiptType, "Print"))
+        Dim definition = SilaPermissionCatalog.Find(SilaPermissionCatalog.ReceiptPermissionKey(receiptType, "Print"))
         If definition Is Nothing Then Return False
         context = New VelratoPermissionContext With {.ResourceKey = definition.ResourceKey, .OwnerUserNo = owner, .SheetID = sheetID}
         Return True

@@ -304,7 +304,7 @@ Public NotInheritable Class VelratoPermissionTemplates
             Return result
         End If
 
-        Dim definitions = VelratoPermissionCatalog.All.ToArray
+        Dim definitions = SilaPermissionCatalog.All.ToArray
         Dim availabilityByKey As New Dictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase)
         Dim scopeAvailability As New Dictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase)
         Try
@@ -362,7 +362,7 @@ Public NotInheritable Class VelratoPermissionTemplates
                         ancestorChainAvailable = False
                         Exit Do
                     End If
-                    Dim current As VelratoPermissionDefinition = VelratoPermissionCatalog.Find(ancestorKey)
+                    Dim current As VelratoPermissionDefinition = SilaPermissionCatalog.Find(ancestorKey)
                     If current Is Nothing Then
                         ancestorChainAvailable = False
                         Exit Do
@@ -456,7 +456,7 @@ Public NotInheritable Class VelratoPermissionTemplates
         ' absent from availabilityByKey or unavailable, stops the walk with a blocker. The child
         ' key and any parents already added stay granted.
         For Each grantedKey As String In result.GrantedKeys.ToArray
-            Dim current = VelratoPermissionCatalog.Find(grantedKey)
+            Dim current = SilaPermissionCatalog.Find(grantedKey)
             Dim visited As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
             Do While current IsNot Nothing AndAlso current.ParentKey <> String.Empty
                 If Not visited.Add(current.ParentKey) OrElse
@@ -466,7 +466,7 @@ Public NotInheritable Class VelratoPermissionTemplates
                     Exit Do
                 End If
                 result.GrantedKeys.Add(current.ParentKey)
-                current = VelratoPermissionCatalog.Find(current.ParentKey)
+                current = SilaPermissionCatalog.Find(current.ParentKey)
             Loop
         Next
 

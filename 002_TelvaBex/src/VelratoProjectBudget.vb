@@ -34,7 +34,7 @@ Public NotInheritable Class VelratoProjectItemVariance
 
     Public ReadOnly Property StatusName As String
         Get
-            Return VelratoProjectItemService.StatusName(Status)
+            Return SilaProjectItemService.StatusName(Status)
         End Get
     End Property
 End Class

@@ -42,7 +42,7 @@ Public NotInheritable Class VelratoProjectStatementService
             ' Without a TblTreeStatic row, or with a zero expense root, Expenses is left unset.
             If [static].Rows.Count > 0 AndAlso ToLong([static].Rows(0)("ExpenseRoot")) > 0 Then
                 Dim periodReason = VelratoInvoiceProfitCalculationService.BuildPeriodExpenseExclusion("q", ToLong([static].Rows(0)("Commission")), ToLong([static].Rows(0)("Discount")))
-                Dim classifiedCosts = VelratoProjectCostAccounts.ExtraCondition(VelratoProjectCostAccounts.ClassifiedCostTreeIds(connection, Nothing, cs, projectId), "q")
+                Dim classifiedCosts = SilaProjectCostAccounts.ExtraCondition(SilaProjectCostAccounts.ClassifiedCostTreeIds(connection, Nothing, cs, projectId), "q")
                 ' The CTE walks every descendant of the expense root. MAXRECURSION 200 makes a
                 ' tree deeper than 200 levels raise an error rather than return a partial total.
                 ' The expense is debit minus credit, so credits reduce it. Journal lines whose
@@ -73,7 +73,7 @@ Public NotInheritable Class VelratoProjectStatementService
         End Using
         ' Runs after the connection is closed, since BuildVariance takes the connection string. It
         ' is only called when SchemaReady reports true.
-        If VelratoProjectItemService.SchemaReady(cs) Then result.Items = VelratoProjectItemService.BuildVariance(cs, projectId, periodFrom, periodTo, 0, False, False)
+        If SilaProjectItemService.SchemaReady(cs) Then result.Items = SilaProjectItemService.BuildVariance(cs, projectId, periodFrom, periodTo, 0, False, False)
         Return result
     End Function
 
@@ -239,8 +239,8 @@ Public NotInheritable Class VelratoProjectStatementService
         result.ProjectName = Convert.ToString(row("ProjectName"), CultureInfo.InvariantCulture)
         result.CustomerName = Convert.ToString(row("CustomerName"), CultureInfo.InvariantCulture)
         result.CostCenterName = Convert.ToString(row("TreeCostName"), CultureInfo.InvariantCulture)
-        result.StateName = VelratoProjectService.StateName(Convert.ToInt32(row("ProjectState"), CultureInfo.InvariantCulture))
-        result.TypeName = VelratoProjectService.TypeName(Convert.ToInt32(row("ProjectType"), CultureInfo.InvariantCulture))
+        result.StateName = SilaProjectService.StateName(Convert.ToInt32(row("ProjectState"), CultureInfo.InvariantCulture))
+        result.TypeName = SilaProjectService.TypeName(Convert.ToInt32(row("ProjectType"), CultureInfo.InvariantCulture))
         If Not IsDBNull(row("DateStart")) Then result.DateStart = Convert.ToDateTime(row("DateStart"), CultureInfo.InvariantCulture)
         If Not IsDBNull(row("DateFinish")) Then result.DateFinish = Convert.ToDateTime(row("DateFinish"), CultureInfo.InvariantCulture)
         result.ContractValue = ToDecimal(row("ContractValue"))

@@ -64,7 +64,7 @@ Public NotInheritable Class VelratoPurchaseAnalysisService
             If SchemaCache.TryGetValue(key, cached) AndAlso cached.Ready AndAlso cached.Variance Then Return cached
         End SyncLock
         Dim shape As New AnalysisSchema
-        Using command As Data.SqlClient.SqlCommand = VelratoOrderWorkflowSql.NewCommand(connection, Nothing, SchemaSql)
+        Using command As Data.SqlClient.SqlCommand = SilaOrderWorkflowSql.NewCommand(connection, Nothing, SchemaSql)
             Using reader As Data.SqlClient.SqlDataReader = command.ExecuteReader
                 ' If no row comes back, every flag stays False and Analyze returns an empty
                 ' result.
@@ -184,7 +184,7 @@ Public NotInheritable Class VelratoPurchaseAnalysisService
     End Function
 
     Public Shared Function Analyze(ByVal connection As Data.SqlClient.SqlConnection, ByVal connectionString As String, ByVal filter As VelratoPurchaseAnalysisFilter) As DataTable
-        VelratoOrderWorkflowSql.RequireOpen(connection, Nothing)
+        SilaOrderWorkflowSql.RequireOpen(connection, Nothing)
         Dim shape As AnalysisSchema = Schema(connection, connectionString)
         If Not shape.Ready Then Return EmptyResult()
         Dim dimensionKey As String = DimensionKeySql(filter.Dimension, shape)
@@ -205,7 +205,7 @@ Public NotInheritable Class VelratoPurchaseAnalysisService
         Dim sql As New Text.StringBuilder()
         sql.Append("WITH books AS (").Append(booksSql).Append("), ")
         sql.Append("lines AS (SELECT h.IDNumber,h.DocumentType,h.FatoraID,b.BookType,h.ItemID,f.DocumentDate,").Append(dimensionKey).Append(" AS DimKey,")
-        sql.Append(VelratoOrderFulfilmentService.BaseQtySql("h")).Append(" AS Qty,").Append(PriceSql("h")).Append(" AS Price,")
+        sql.Append(SilaOrderFulfilmentService.BaseQtySql("h")).Append(" AS Qty,").Append(PriceSql("h")).Append(" AS Price,")
         sql.Append("CONVERT(decimal(21,6),ISNULL(i.ItemCost,0)) AS ItemCost,").Append(expenseSql).Append(" AS Expense ")
         ' Books are matched on f.DocumentType, so a header's DocumentType holds the SheetID of its
         ' book.
@@ -266,7 +266,7 @@ Public NotInheritable Class VelratoPurchaseAnalysisService
         sql.Append("FROM g ORDER BY ").Append(If(filter.Dimension = VelratoPurchaseAnalysisDimension.Month, "g.DimKey", "g.Value DESC,g.DimKey"))
         ' Every parameter is always passed, even when its clause was not appended. ToDate gets one
         ' day added because @to is exclusive, so the whole ToDate day is included.
-        Dim result As DataTable = VelratoOrderWorkflowSql.Query(connection, Nothing, sql.ToString, "@from", If(filter.FromDate.HasValue, CObj(filter.FromDate.Value.Date), DBNull.Value), "@to", If(filter.ToDate.HasValue, CObj(filter.ToDate.Value.Date.AddDays(1)), DBNull.Value), "@user", filter.UserNo, "@supplier", filter.SupplierTreeID, "@item", filter.ItemID, "@category", filter.CategoryID, "@branch", filter.BranchID, "@project", filter.ProjectID)
+        Dim result As DataTable = SilaOrderWorkflowSql.Query(connection, Nothing, sql.ToString, "@from", If(filter.FromDate.HasValue, CObj(filter.FromDate.Value.Date), DBNull.Value), "@to", If(filter.ToDate.HasValue, CObj(filter.ToDate.Value.Date.AddDays(1)), DBNull.Value), "@user", filter.UserNo, "@supplier", filter.SupplierTreeID, "@item", filter.ItemID, "@category", filter.CategoryID, "@branch", filter.BranchID, "@project", filter.ProjectID)
         result.TableName = "PurchaseAnalysis"
         Return result
     End Function
@@ -302,7 +302,7 @@ Public NotInheritable Class VelratoPurchaseAnalysisService
                 Return empty
             End If
             ' A NULL IsActive counts as active.
-            Return VelratoOrderWorkflowSql.Query(connection, Nothing, "SELECT CategoryID,CategoryName FROM dbo.TblItemCategory WHERE ISNULL(Del,0)=0 AND ISNULL(IsActive,1)=1 ORDER BY SortOrder,CategoryName")
+            Return SilaOrderWorkflowSql.Query(connection, Nothing, "SELECT CategoryID,CategoryName FROM dbo.TblItemCategory WHERE ISNULL(Del,0)=0 AND ISNULL(IsActive,1)=1 ORDER BY SortOrder,CategoryName")
         End Using
     End Function
 

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.Globalization
 Imports System.Text.RegularExpressions
-Imports TelvaBex.VelratoOrderWorkflowSql
+Imports TelvaBex.SilaOrderWorkflowSql
 
 ''' <summary>
 ''' مطابقة فاتورة الشراء لأمر الشراء واستلامه: فروق السعر لكل بند،
@@ -286,7 +286,7 @@ Public NotInheritable Class VelratoPurchaseMatchService
                         connection, transaction, group.DocType)
 
                 Dim progressByLine As Dictionary(Of Long, VelratoOrderLineProgress) =
-                    VelratoOrderFulfilmentService.LineProgress(
+                    SilaOrderFulfilmentService.LineProgress(
                         connection, transaction, group.DocType, group.FatoraID) _
                     .ToDictionary(Function(item) item.LineID)
 
@@ -407,8 +407,8 @@ Public NotInheritable Class VelratoPurchaseMatchService
         ' tolerance, or no rows at all, are recorded without it.
         If rows.Any(Function(item) Not item.WithinTolerance) Then
             Dim allow As Func(Of String, Boolean) = If(canExecute,
-                New Func(Of String, Boolean)(AddressOf VelratoOrderWorkflowHost.CanExecute))
-            Dim permission As String = VelratoOrderWorkflowHost.PermissionKey(
+                New Func(Of String, Boolean)(AddressOf SilaOrderWorkflowHost.CanExecute))
+            Dim permission As String = SilaOrderWorkflowHost.PermissionKey(
                 2, "varianceaccept")
             ' An empty permission key denies, whatever the delegate would return.
             If permission = String.Empty OrElse

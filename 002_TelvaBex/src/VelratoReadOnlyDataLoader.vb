@@ -116,7 +116,7 @@ Public Module VelratoReadOnlyDataLoader
                     source.Open()
                     ' Keyed posting locks allow a snapshot read; otherwise the read is
                     ' read committed under the shared posting lock.
-                    Dim keyedReads = VelratoPostingLocks.KeyedAvailable(source, Nothing)
+                    Dim keyedReads = SilaPostingLocks.KeyedAvailable(source, Nothing)
                     Using transaction = source.BeginTransaction(
                         If(keyedReads, IsolationLevel.Snapshot, IsolationLevel.ReadCommitted))
                         ' The single-batch path needs both ids above zero and the switch on. It is
@@ -129,7 +129,7 @@ Public Module VelratoReadOnlyDataLoader
                                sql.IndexOf("@qaid", StringComparison.OrdinalIgnoreCase) >= 0) Then
                             ' The opening stamp and the display statements are read in one batch.
                             Dim invoiceLockPrelude =
-                                If(VelratoPostingLocks.TryEnterRead(source, transaction), "",
+                                If(SilaPostingLocks.TryEnterRead(source, transaction), "",
                                 "DECLARE @result int; EXEC @result=sys.sp_getapplock @Resource=N'Velrato.Invoice.InventoryPosting',@LockMode=N'Shared',@LockOwner=N'Transaction',@LockTimeout=20000; IF @result<0 THROW 51000,N'تعذر بدء ترصيد الفاتورة؛ توجد عملية أخرى قيد الحفظ. أعد المحاولة بعد اكتمالها.',1;" & Environment.NewLine)
                             Dim frozenLineOrder = VelratoDocumentLineOrder.IsReady(source, transaction, True)
                             Dim stampOrderSql = VelratoDocumentLineOrder.OrderSql(frozenLineOrder, "b")
@@ -138,11 +138,11 @@ Public Module VelratoReadOnlyDataLoader
                             ' read lock for this transaction. Otherwise it takes the shared
                             ' application lock inside the batch with a 20000 ms timeout and throws
                             ' 51000 when the lock is not granted.
-                            Dim stampedDataSet = VelratoInvoiceLineOrderService.ReadOpeningStampWithDisplay(
+                            Dim stampedDataSet = SilaInvoiceLineOrderService.ReadOpeningStampWithDisplay(
                                 source, transaction, orderInvoice, orderSheet, invoiceLockPrelude,
-                                sqlQueries.Select(Function(sql) VelratoInvoiceLineOrderService.ApplyReadOrder(sql,
+                                sqlQueries.Select(Function(sql) SilaInvoiceLineOrderService.ApplyReadOrder(sql,
                                 stampOrderSql)), stampReadOrderSql)
-                            VelratoInvoiceLineOrderService.AttachReadOrder(stampedDataSet, stampReadOrderSql, frozenLineOrder)
+                            SilaInvoiceLineOrderService.AttachReadOrder(stampedDataSet, stampReadOrderSql, frozenLineOrder)
                             ' The application lock is owned by the transaction, so committing
                             ' releases it.
                             transaction.Commit()
@@ -150,15 +150,15 @@ Public Module VelratoReadOnlyDataLoader
                         End If
                         ' On this path the posting read lock is taken before the stamp read and
                         ' the display statements, and it is held until the commit.
-                        VelratoInventoryAtomicOperations.AcquireInvoicePostingReadLock(source, transaction)
+                        SilaInventoryAtomicOperations.AcquireInvoicePostingReadLock(source, transaction)
                         Dim stampReadOrderSql2 As String = Nothing
                         Dim frozenLineOrder2 = False
                         Dim frozenLineOrderSql = sqlQueries
                         If orderInvoice > 0 AndAlso orderSheet > 0 Then
-                            stampReadOrderSql2 = VelratoInvoiceLineOrderService.ReadOpeningStampWithLockHeld(source, transaction, orderInvoice, orderSheet)
+                            stampReadOrderSql2 = SilaInvoiceLineOrderService.ReadOpeningStampWithLockHeld(source, transaction, orderInvoice, orderSheet)
                             frozenLineOrder2 = VelratoDocumentLineOrder.IsReady(source, transaction, True)
                             Dim readOrderSql2 = VelratoDocumentLineOrder.OrderSql(frozenLineOrder2, "b")
-                            frozenLineOrderSql = sqlQueries.Select(Function(sql) VelratoInvoiceLineOrderService.ApplyReadOrder(sql, readOrderSql2)).ToArray()
+                            frozenLineOrderSql = sqlQueries.Select(Function(sql) SilaInvoiceLineOrderService.ApplyReadOrder(sql, readOrderSql2)).ToArray()
                         End If
                         ' Unlike the other batches, the newline comes after the semicolon here.
                         ' The fixed 60 second timeout ignores the caller.
@@ -168,7 +168,7 @@ Public Module VelratoReadOnlyDataLoader
                                 Dim displaySet As New DataSet()
                                 display.Fill(displaySet)
                                 If stampReadOrderSql2 IsNot Nothing Then
-                                    VelratoInvoiceLineOrderService.AttachReadOrder(displaySet, stampReadOrderSql2, frozenLineOrder2)
+                                    SilaInvoiceLineOrderService.AttachReadOrder(displaySet, stampReadOrderSql2, frozenLineOrder2)
                                 End If
                                 transaction.Commit()
                                 Return displaySet
@@ -274,13 +274,13 @@ Public Module VelratoReadOnlyDataLoader
                                     Using transaction = source.BeginTransaction(IsolationLevel.Serializable)
                                         Dim frozenLineOrderSql As String = Nothing
                                         If invoiceLineOrdering Then
-                                            VelratoInventoryAtomicOperations.AcquireInvoicePostingReadLock(source, transaction)
+                                            SilaInventoryAtomicOperations.AcquireInvoicePostingReadLock(source, transaction)
                                             frozenLineOrderSql = VelratoDocumentLineOrder.OrderSql(source, transaction, True, "b")
                                         End If
                                         For queryIndex = 0 To sqlQueries.Length - 1
                                             cancellationToken.ThrowIfCancellationRequested()
                                             Using command = New SqlCommand(
-                                                If(invoiceLineOrdering, VelratoInvoiceLineOrderService.ApplyReadOrder(sqlQueries(queryIndex), frozenLineOrderSql), sqlQueries(queryIndex)),
+                                                If(invoiceLineOrdering, SilaInvoiceLineOrderService.ApplyReadOrder(sqlQueries(queryIndex), frozenLineOrderSql), sqlQueries(queryIndex)),
                                                 source, transaction)
                                                 ' Unlike the other paths, the timeout is not raised
                                                 ' to at least 1, and for SqlCommand 0 means wait
@@ -724,7 +724,7 @@ Public Module VelratoReadOnlyDataLoader
     Friend Function ExecuteAccountingTotalsBatchAsync(sqlQueries As String(),
                                                       Optional commandTimeoutSeconds As Integer = 30,
                                                       Optional cancellationToken As CancellationToken = Nothing) As Task(Of DataSet)
-        If Not VelratoDocumentClassification.IsRestrictedSession() Then
+        If Not SilaDocumentClassification.IsRestrictedSession() Then
             Return ExecuteDataSetBatchAsync(sqlQueries, commandTimeoutSeconds, cancellationToken)
         End If
 

@@ -32,7 +32,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
 
         Dim pending As SilaPendingPlanSession = Nothing
         Dim pendingMessage As String = ""
-        If VelratoAiSessionStore.TryGetLatestPendingPlanByChat(chatId, pending, pendingMessage) AndAlso
+        If SilaAiSessionStore.TryGetLatestPendingPlanByChat(chatId, pending, pendingMessage) AndAlso
            pending IsNot Nothing AndAlso
            String.Equals(If(pending.RouteType, ""), RouteType, StringComparison.OrdinalIgnoreCase) Then
             result = ContinueFromText(chatId, pending, text, logContext)
@@ -60,7 +60,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
 
         Dim pending As SilaPendingPlanSession = Nothing
         Dim pendingMessage As String = ""
-        If Not VelratoAiSessionStore.TryGetPendingPlan(sessionId, chatId, pending, pendingMessage) OrElse pending Is Nothing Then
+        If Not SilaAiSessionStore.TryGetPendingPlan(sessionId, chatId, pending, pendingMessage) OrElse pending Is Nothing Then
             Return SilaProcessResult.CreateFailure(T("expired"), "")
         End If
 
@@ -70,13 +70,13 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
 
         Dim draft = LoadDraft(pending)
         If draft Is Nothing Then
-            VelratoAiSessionStore.RemovePendingPlan(sessionId)
+            SilaAiSessionStore.RemovePendingPlan(sessionId)
             Return SilaProcessResult.CreateFailure(T("cannot_continue"), "")
         End If
 
         Select Case action
             Case "cancel"
-                VelratoAiSessionStore.RemovePendingPlan(sessionId)
+                SilaAiSessionStore.RemovePendingPlan(sessionId)
                 Return SilaProcessResult.CreateSuccess(T("cancelled"), "", 0, "", "", "", "", "application/pdf")
 
             Case PendingAccount, "acct"
@@ -87,7 +87,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
                 draft.AccountName = If(If(selectedAccount Is Nothing, "", selectedAccount.Label), "")
                 draft.AccountCode = If(If(selectedAccount Is Nothing, "", selectedAccount.SecondaryLabel), "")
                 ApplyAccountToPlan(draft)
-                VelratoAiSessionStore.RemovePendingPlan(sessionId)
+                SilaAiSessionStore.RemovePendingPlan(sessionId)
                 Return Advance(chatId, draft, Nothing, logContext)
 
             Case "book"
@@ -104,7 +104,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
             Case "all"
                 SelectAllBooks(draft)
                 ApplyBooksToPlan(draft)
-                VelratoAiSessionStore.RemovePendingPlan(sessionId)
+                SilaAiSessionStore.RemovePendingPlan(sessionId)
                 Return Advance(chatId, draft, Nothing, logContext)
 
             Case "done", "continue"
@@ -112,7 +112,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
                     SelectAllBooks(draft)
                 End If
                 ApplyBooksToPlan(draft)
-                VelratoAiSessionStore.RemovePendingPlan(sessionId)
+                SilaAiSessionStore.RemovePendingPlan(sessionId)
                 Return Advance(chatId, draft, Nothing, logContext)
 
             Case "editbooks"
@@ -120,35 +120,35 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
 
             Case "editperiod"
                 ClearPeriodFilters(draft.Plan)
-                VelratoAiSessionStore.RemovePendingPlan(sessionId)
+                SilaAiSessionStore.RemovePendingPlan(sessionId)
                 Return ShowPeriodModePicker(chatId, draft, logContext)
 
             Case "sendlimit"
                 RemoveFilter(draft.Plan, "_receipt_batch_send_all")
                 SetOrAddFilter(draft.Plan, "_receipt_batch_send_limit", "=", "true")
-                draft.Plan.Limit = VelratoReportOutputPolicy.InvoiceDetailBatchLimit
-                VelratoAiSessionStore.RemovePendingPlan(sessionId)
+                draft.Plan.Limit = SilaReportOutputPolicy.InvoiceDetailBatchLimit
+                SilaAiSessionStore.RemovePendingPlan(sessionId)
                 Return ExecuteBatchPrint(chatId, draft, logContext, False)
 
             Case "sendall"
                 ConfirmSendAll(draft)
-                VelratoAiSessionStore.RemovePendingPlan(sessionId)
+                SilaAiSessionStore.RemovePendingPlan(sessionId)
                 Return ExecuteBatchPrint(chatId, draft, logContext, False)
 
             Case "pcur"
                 ApplyRelativeMonth(draft.Plan, 0)
-                VelratoAiSessionStore.RemovePendingPlan(sessionId)
+                SilaAiSessionStore.RemovePendingPlan(sessionId)
                 Return Advance(chatId, draft, Nothing, logContext)
 
             Case "pprev"
                 ApplyRelativeMonth(draft.Plan, -1)
-                VelratoAiSessionStore.RemovePendingPlan(sessionId)
+                SilaAiSessionStore.RemovePendingPlan(sessionId)
                 Return Advance(chatId, draft, Nothing, logContext)
 
             Case "pnone"
                 ClearPeriodFilters(draft.Plan)
                 SetOrAddFilter(draft.Plan, "receipt_batch_period_confirmed", "=", "all")
-                VelratoAiSessionStore.RemovePendingPlan(sessionId)
+                SilaAiSessionStore.RemovePendingPlan(sessionId)
                 Return Advance(chatId, draft, Nothing, logContext)
 
             Case "pdate"
@@ -168,7 +168,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
                                              logContext As SilaAiLogContext) As SilaProcessResult
         Dim draft = LoadDraft(pending)
         If draft Is Nothing Then
-            VelratoAiSessionStore.RemovePendingPlan(pending.SessionId)
+            SilaAiSessionStore.RemovePendingPlan(pending.SessionId)
             Return SilaProcessResult.CreateFailure(T("cannot_continue"), "")
         End If
 
@@ -176,31 +176,31 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
             Case PendingAccount
                 draft.AccountText = ExtractAccountText(text)
                 If draft.AccountText = "" Then draft.AccountText = text.Trim()
-                VelratoAiSessionStore.RemovePendingPlan(pending.SessionId)
+                SilaAiSessionStore.RemovePendingPlan(pending.SessionId)
                 Return Advance(chatId, draft, Nothing, logContext)
 
             Case PendingPeriodMode
                 If Not ApplySmartPeriodAnswer(draft.Plan, text, logContext) Then
                     Return ShowPeriodParseFailure(chatId, draft)
                 End If
-                VelratoAiSessionStore.RemovePendingPlan(pending.SessionId)
+                SilaAiSessionStore.RemovePendingPlan(pending.SessionId)
                 Return Advance(chatId, draft, Nothing, logContext)
 
             Case PendingLimitConfirm
                 If IsSendAllConfirmationText(text) Then
                     ConfirmSendAll(draft)
-                    VelratoAiSessionStore.RemovePendingPlan(pending.SessionId)
+                    SilaAiSessionStore.RemovePendingPlan(pending.SessionId)
                     Return ExecuteBatchPrint(chatId, draft, logContext, False)
                 End If
                 If IsLimitConfirmationText(text) Then
                     RemoveFilter(draft.Plan, "_receipt_batch_send_all")
                     SetOrAddFilter(draft.Plan, "_receipt_batch_send_limit", "=", "true")
-                    draft.Plan.Limit = VelratoReportOutputPolicy.InvoiceDetailBatchLimit
-                    VelratoAiSessionStore.RemovePendingPlan(pending.SessionId)
+                    draft.Plan.Limit = SilaReportOutputPolicy.InvoiceDetailBatchLimit
+                    SilaAiSessionStore.RemovePendingPlan(pending.SessionId)
                     Return ExecuteBatchPrint(chatId, draft, logContext, False)
                 End If
                 If ApplySmartPeriodAnswer(draft.Plan, text, logContext) Then
-                    VelratoAiSessionStore.RemovePendingPlan(pending.SessionId)
+                    SilaAiSessionStore.RemovePendingPlan(pending.SessionId)
                     Return Advance(chatId, draft, Nothing, logContext)
                 End If
                 Return ShowLimitConfirmation(chatId, draft, logContext)
@@ -236,7 +236,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         ClearResolutionState(draft.Plan)
 
         Dim authError As String = ""
-        If Not VelratoPermissionService.AuthorizePlan(chatId, draft.Plan, logContext, authError) Then
+        If Not SilaPermissionService.AuthorizePlan(chatId, draft.Plan, logContext, authError) Then
             Return SilaProcessResult.CreateFailure(If(String.IsNullOrWhiteSpace(authError), U(""), authError), "")
         End If
 
@@ -246,8 +246,8 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
     Private Shared Function BuildInitialDraft(text As String,
                                               logContext As SilaAiLogContext) As SilaReceiptBatchPrintDraft
         Dim plan = BuildBasePlan(text)
-        plan = VelratoQueryPlanNormalizer.Normalize(plan, logContext)
-        plan = VelratoBusinessRuleEnricher.Enrich(plan, logContext)
+        plan = SilaQueryPlanNormalizer.Normalize(plan, logContext)
+        plan = SilaBusinessRuleEnricher.Enrich(plan, logContext)
         ApplyDateRange(plan, text, logContext)
         ApplyReceiptNumberRange(plan, text, logContext)
         ApplyDocumentTypeFromText(plan, text)
@@ -276,7 +276,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
             .QueryShape = "list_report",
             .OutputPreference = "pdf",
             .RequiresSingleEntity = False,
-            .Limit = VelratoReportOutputPolicy.InvoiceDetailBatchLimit + 1
+            .Limit = SilaReportOutputPolicy.InvoiceDetailBatchLimit + 1
         }
     End Function
 
@@ -287,7 +287,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
             Return SaveAndAsk(chatId, draft, PendingAccount, T("ask_account"), Nothing)
         End If
 
-        Dim resolved = VelratoTreeResolver.Resolve(
+        Dim resolved = SilaTreeResolver.Resolve(
             New VelratoEntityRef(PendingAccount) With {.Text = draft.AccountText},
             PendingAccount,
             logContext)
@@ -312,7 +312,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
     Private Shared Function ResolveOrAskBooks(chatId As Long,
                                               draft As SilaReceiptBatchPrintDraft,
                                               logContext As SilaAiLogContext) As SilaProcessResult
-        If VelratoSqlFilterBuilder.GetFilterValue(draft.Plan, "document_type") <> "" Then Return Nothing
+        If SilaSqlFilterBuilder.GetFilterValue(draft.Plan, "document_type") <> "" Then Return Nothing
 
         Dim options = VelratoSheetResolver.GetReceiptSheetOptions(If(draft.ReceiptKind, ""), If(draft.OriginalText, ""), logContext)
         If options Is Nothing OrElse options.Count = 0 Then Return SilaProcessResult.CreateFailure(T("no_books"), "")
@@ -381,7 +381,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
                                                   draft As SilaReceiptBatchPrintDraft,
                                                   logContext As SilaAiLogContext) As SilaProcessResult
         Dim pending = SaveDraftSession(chatId, draft, PendingLimitConfirm, Nothing)
-        Dim limit = VelratoReportOutputPolicy.InvoiceDetailBatchLimit
+        Dim limit = SilaReportOutputPolicy.InvoiceDetailBatchLimit
         Dim matchedCount = If(draft Is Nothing OrElse draft.MatchedCount <= 0, limit + 1, draft.MatchedCount)
         Dim sendLimitText = T("send_first") & limit.ToString(CultureInfo.InvariantCulture)
         Dim sendLimitData = "rcptpb|" & pending.SessionId & "|sendlimit|0"
@@ -432,7 +432,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
             .ExpiresAt = DateTime.Now.AddMinutes(15),
             .Options = list
         }
-        VelratoAiSessionStore.SavePendingPlan(session)
+        SilaAiSessionStore.SavePendingPlan(session)
         Return session
     End Function
 
@@ -466,7 +466,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
 
     Private Shared Sub ApplyAccountToPlan(draft As SilaReceiptBatchPrintDraft)
         If draft Is Nothing OrElse draft.Plan Is Nothing OrElse draft.AccountId <= 0 Then Return
-        If draft.Plan.Entities Is Nothing Then draft.Plan.Entities = New VelratoPlanEntities()
+        If draft.Plan.Entities Is Nothing Then draft.Plan.Entities = New SilaPlanEntities()
         draft.Plan.Entities.EnsureDefaults()
         draft.Plan.Entities.Account = New VelratoEntityRef(PendingAccount) With {
             .Id = draft.AccountId,
@@ -505,7 +505,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
 
     Private Shared Function DescribeSelectedBooks(draft As SilaReceiptBatchPrintDraft) As String
         If draft Is Nothing Then Return T("available_books")
-        Dim filteredDocumentType = VelratoSqlFilterBuilder.GetFilterValue(draft.Plan, "document_type")
+        Dim filteredDocumentType = SilaSqlFilterBuilder.GetFilterValue(draft.Plan, "document_type")
         If filteredDocumentType <> "" Then Return T("book_no") & filteredDocumentType
         If draft.BookOptions Is Nothing OrElse draft.BookOptions.Count = 0 Then Return T("available_books")
         If draft.SelectedDocumentTypeIds Is Nothing OrElse draft.SelectedDocumentTypeIds.Count = 0 Then Return T("all_receipt_books")
@@ -538,7 +538,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         Dim refusal = VelratoTelegramSecrecy.RestrictedReaderRefusal()
         If refusal IsNot Nothing Then Return refusal
         LockBatchPlan(draft, logContext)
-        Dim result = VelratoAiOrchestrator.ExecutePlan(chatId, draft.Plan, logContext)
+        Dim result = SilaAiOrchestrator.ExecutePlan(chatId, draft.Plan, logContext)
         If askForLimitConfirmation AndAlso IsBatchLimitFailure(result) Then
             draft.MatchedCount = ExtractMatchedCountFromLimitMessage(result)
             Return ShowLimitConfirmation(chatId, draft, logContext)
@@ -558,7 +558,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         draft.Plan.OutputPreference = "pdf"
         draft.Plan.RequiresSingleEntity = False
         If Not draft.Plan.Limit.HasValue OrElse draft.Plan.Limit.Value <= 0 Then
-            draft.Plan.Limit = VelratoReportOutputPolicy.InvoiceDetailBatchLimit + 1
+            draft.Plan.Limit = SilaReportOutputPolicy.InvoiceDetailBatchLimit + 1
         End If
     End Sub
 
@@ -570,7 +570,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
     Private Shared Function IsReceiptBatchPrintRequest(text As String) As Boolean
         Dim n = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).Trim()
         If n = "" Then Return False
-        If VelratoBusinessRules.IsReceiptMovementReportRequestText(n) Then Return False
+        If SilaBusinessRules.IsReceiptMovementReportRequestText(n) Then Return False
         If ContainsAny(n, U("0627 0646 0634 0627 0621"), U("0625 0646 0634 0627 0621"), U(""), U("0627 0639 0645 0644")) Then Return False
         If Not ContainsAny(n, U(""), U("")) Then Return False
         If Regex.IsMatch(n, U("0631 0642 0645") & "\s*[0-9]", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant) AndAlso
@@ -710,7 +710,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
 
         Dim fromDate As DateTime = Nothing
         Dim toDate As DateTime = Nothing
-        If TryExtractCleanDateRange(text, fromDate, toDate) OrElse VelratoDateRangeResolver.TryExtractCustomRange(text, fromDate, toDate) Then
+        If TryExtractCleanDateRange(text, fromDate, toDate) OrElse SilaDateRangeResolver.TryExtractCustomRange(text, fromDate, toDate) Then
             ClearPeriodFilters(plan)
             plan.DateRange.Kind = "custom"
             plan.DateRange.From = fromDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
@@ -718,7 +718,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
             Return True
         End If
 
-        Dim resolved = VelratoDateRangeResolver.Resolve(text, plan.DateRange, logContext)
+        Dim resolved = SilaDateRangeResolver.Resolve(text, plan.DateRange, logContext)
         If resolved IsNot Nothing AndAlso
            Not String.Equals(If(resolved.Kind, ""), "none", StringComparison.OrdinalIgnoreCase) AndAlso
            Not String.IsNullOrWhiteSpace(resolved.From) AndAlso
@@ -798,14 +798,14 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
     Private Shared Function HasPeriodFilter(plan As SilaQueryPlan) As Boolean
         If plan Is Nothing Then Return False
         If plan.DateRange IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(plan.DateRange.From) AndAlso Not String.IsNullOrWhiteSpace(plan.DateRange.To) Then Return True
-        If VelratoSqlFilterBuilder.GetFilterValue(plan, "receipt_batch_period_confirmed") <> "" Then Return True
-        Return VelratoSqlFilterBuilder.GetFilterValue(plan, "receipt_id_from") <> "" OrElse
-               VelratoSqlFilterBuilder.GetFilterValue(plan, "receipt_id_to") <> ""
+        If SilaSqlFilterBuilder.GetFilterValue(plan, "receipt_batch_period_confirmed") <> "" Then Return True
+        Return SilaSqlFilterBuilder.GetFilterValue(plan, "receipt_id_from") <> "" OrElse
+               SilaSqlFilterBuilder.GetFilterValue(plan, "receipt_id_to") <> ""
     End Function
 
     Private Shared Function HasBookFilter(plan As SilaQueryPlan) As Boolean
-        Return VelratoSqlFilterBuilder.GetFilterValue(plan, "document_type") <> "" OrElse
-               VelratoSqlFilterBuilder.GetFilterValue(plan, "document_types") <> ""
+        Return SilaSqlFilterBuilder.GetFilterValue(plan, "document_type") <> "" OrElse
+               SilaSqlFilterBuilder.GetFilterValue(plan, "document_types") <> ""
     End Function
 
     Private Shared Sub ClearResolutionState(plan As SilaQueryPlan)
@@ -842,13 +842,13 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
     End Sub
 
     Private Shared Function HasFilter(plan As SilaQueryPlan, fieldName As String) As Boolean
-        Return VelratoSqlFilterBuilder.GetFilterValue(plan, fieldName) <> ""
+        Return SilaSqlFilterBuilder.GetFilterValue(plan, fieldName) <> ""
     End Function
 
     Private Shared Function IsLimitConfirmationText(text As String) As Boolean
         Dim n = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).Trim()
         If n = "" Then Return False
-        If n.Contains(VelratoReportOutputPolicy.InvoiceDetailBatchLimit.ToString(CultureInfo.InvariantCulture)) Then Return True
+        If n.Contains(SilaReportOutputPolicy.InvoiceDetailBatchLimit.ToString(CultureInfo.InvariantCulture)) Then Return True
         Return ContainsAny(n, U("0623 0648 0644"), U("0627 0648 0644"), U(""), U("0623 0631 0633 0644"), U("0627 0631 0633 0644"), U("0627 0637 0628 0639"))
     End Function
 
@@ -874,7 +874,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         Dim text = If(result Is Nothing, "", If(result.MessageText, ""))
         Dim match = Regex.Match(VelratoCanonicalTerms.NormalizeDigitsToWestern(text).Trim(), "\d+", RegexOptions.CultureInvariant)
         If match.Success Then Return SafeInt(match.Value)
-        Return VelratoReportOutputPolicy.InvoiceDetailBatchLimit + 1
+        Return SilaReportOutputPolicy.InvoiceDetailBatchLimit + 1
     End Function
 
     Private Shared Function ContainsAny(text As String, ParamArray needles As String()) As Boolean

@@ -275,7 +275,7 @@ Public NotInheritable Class VelratoReceiptFastSave
             For index = 0 To accountIds.Count - 1
                 Dim parameter = "@acct" & index.ToString(CultureInfo.InvariantCulture)
                 sql.Parameters.Add(parameter, SqlDbType.BigInt).Value = accountIds(index)
-                batch.Append(VelratoInventoryAtomicOperations.RefreshAccountSql(parameter, False, False)).Append(" ")
+                batch.Append(SilaInventoryAtomicOperations.RefreshAccountSql(parameter, False, False)).Append(" ")
             Next
             sql.Parameters.Add("@debit", SqlDbType.BigInt).Value = request.DebitTreeID
             sql.Parameters.Add("@credit", SqlDbType.BigInt).Value = request.CreditTreeID
@@ -314,7 +314,7 @@ Public NotInheritable Class VelratoReceiptFastSave
         ' save back in Commit.
         For Each currencyId In currencyIds
             If currencyId <> request.BaseCurrencyID Then _
-                VelratoReceiptEntryService.RecalculateCurrencyCost(
+                SilaReceiptEntryService.RecalculateCurrencyCost(
                     connection, transaction, CInt(currencyId), CInt(request.BaseCurrencyID))
         Next
 
@@ -427,38 +427,38 @@ Public NotInheritable Class VelratoReceiptFastSave
     End Function
 
     Private Shared Sub AppendDimensionSync(sql As StringBuilder, request As VelratoReceiptFastSaveRequest)
-        Dim projectId = VelratoDimensionTags.ToId(request.ProjectID)
+        Dim projectId = SilaDimensionTags.ToId(request.ProjectID)
         ' The project item is kept only under a positive project. Otherwise it is forced to 0.
-        Dim projectItemId As Long = If(projectId > 0, VelratoDimensionTags.ToId(request.ProjectItemID), 0L)
+        Dim projectItemId As Long = If(projectId > 0, SilaDimensionTags.ToId(request.ProjectItemID), 0L)
         ' An active projects feature writes the tag even when the ID is zero, so an earlier
         ' project tag can be cleared. The "<>" filter skips rows that already hold the value.
         If projectId <> 0 OrElse request.ProjectsEnabled Then
             Dim projectText = projectId.ToString(CultureInfo.InvariantCulture)
             sql.Append(
                 "UPDATE TblQaidNo SET ProjectID=" &
-                VelratoDimensionTags.SqlValue(projectId) &
+                SilaDimensionTags.SqlValue(projectId) &
                 " WHERE QaidID=@qaid AND ISNULL(ProjectID,0)<>" &
                 projectText & "; ")
             sql.Append(
                 "IF COL_LENGTH(N'dbo.TblQaidNo',N'ProjectItemID') IS NOT NULL EXEC sp_executesql " &
-                "N'UPDATE TblQaidNo SET ProjectItemID=" & VelratoDimensionTags.SqlValue(projectItemId) &
+                "N'UPDATE TblQaidNo SET ProjectItemID=" & SilaDimensionTags.SqlValue(projectItemId) &
                 " WHERE QaidID=@q AND ISNULL(ProjectItemID,0)<>" &
                 projectItemId.ToString(CultureInfo.InvariantCulture) &
                 "',N'@q bigint',@qaid; ")
         End If
-        Dim branchId = VelratoDimensionTags.ToId(request.BranchID)
+        Dim branchId = SilaDimensionTags.ToId(request.BranchID)
         If branchId <> 0 OrElse request.BranchSessionActive Then
             Dim branchText = branchId.ToString(CultureInfo.InvariantCulture)
             sql.Append(
                 "UPDATE TblQaidNo SET BranchID=" &
-                VelratoDimensionTags.SqlValue(branchId) &
+                SilaDimensionTags.SqlValue(branchId) &
                 " WHERE QaidID=@qaid AND ISNULL(BranchID,0)<>" &
                 branchText & "; ")
             ' The branch is written to both the header and its lines. The lines are matched by
             ' document as well as header.
             sql.Append(
                 "UPDATE TblQaid SET BranchID=" &
-                VelratoDimensionTags.SqlValue(branchId) &
+                SilaDimensionTags.SqlValue(branchId) &
                 " WHERE DocumentType=@sheet AND DocumentID=@esal AND QaidID=@qaid" &
                 " AND ISNULL(BranchID,0)<>" & branchText & "; ")
         End If
@@ -555,7 +555,7 @@ Public NotInheritable Class VelratoReceiptFastSave
                 For index = 0 To accountIds.Count - 1
                     Dim parameter = "@acct" & index.ToString(CultureInfo.InvariantCulture)
                     sql.Parameters.Add(parameter, SqlDbType.BigInt).Value = accountIds(index)
-                    batch.Append(VelratoInventoryAtomicOperations.RefreshAccountSql(parameter, False, False)).Append(" ")
+                    batch.Append(SilaInventoryAtomicOperations.RefreshAccountSql(parameter, False, False)).Append(" ")
                 Next
                 sql.CommandText = batch.ToString()
                 sql.ExecuteNonQuery()

@@ -72,7 +72,7 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
     End Property
 
     Public Overrides Function SniffColumns(cells As IList(Of String())) As IDictionary(Of Integer, String)
-        Return VelratoImportColumnSniffer.Sniff(cells, New VelratoImportColumnSniffer.Roles() With {
+        Return SilaImportColumnSniffer.Sniff(cells, New SilaImportColumnSniffer.Roles() With {
             .AccountField = "Account",
             .AmountField = "Amount",
             .DateField = "DocumentDate",
@@ -143,7 +143,7 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
             ' Rows proposing the same new account share one key, so the account appears once in
             ' the preview with all its row numbers. The comparison is ordinal, so names that
             ' differ only in case stay separate.
-            Dim newValueByKey As New Dictionary(Of String, VelratoImportNewValue)(StringComparer.Ordinal)
+            Dim newValueByKey As New Dictionary(Of String, SilaImportNewValue)(StringComparer.Ordinal)
             ' رصيد عملي لكل طرف عبر الأسطر: يكشف التراكم المتجاوز للسقف.
             Dim runningBalance As New Dictionary(Of Long, Decimal)
 
@@ -152,10 +152,10 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
             For Each row In rows.Where(Function(r) Not r.HasErrors)
                 Dim proposal = ResolveParty(row, accounts, connection, Nothing, context, createdParentPaths)
                 If proposal IsNot Nothing Then
-                    Dim existing As VelratoImportNewValue = Nothing
+                    Dim existing As SilaImportNewValue = Nothing
                     If Not newValueByKey.TryGetValue(proposal.Key, existing) Then
-                        existing = New VelratoImportNewValue With {
-                        .Kind = VelratoImportNewValueKind.Account,
+                        existing = New SilaImportNewValue With {
+                        .Kind = SilaImportNewValueKind.Account,
                         .Key = proposal.Key,
                         .DisplayText = $"{If(proposal.TypedNumber <> "", proposal.TypedNumber & " - ", "")}{proposal.Name}  (تحت: {accounts.ById(proposal.ParentID).Display})",
                         .SimilarHint = If(row.Suggestions.ContainsKey("Account"), "مشابه: " & row.Suggestions("Account"), "")}
@@ -299,7 +299,7 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
         ' العملة وسعر الصرف.
         Dim currencyID As Long = _settings.DefaultCurrencyID
         If row.HasValue("CurrName") Then
-            currencyID = VelratoImportNewItemSupport.ResolveCurrency(refs.Currencies, row.GetText("CurrName"))
+            currencyID = SilaImportNewItemSupport.ResolveCurrency(refs.Currencies, row.GetText("CurrName"))
             If currencyID <= 0 Then
                 row.AddError("CurrName", "العملة غير معرفة في النظام.")
                 ' This early return also skips the rate, cost centre and project checks for the
@@ -403,7 +403,7 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
         ' حساب إيرادات أو مصروفات يلزمه مشروع عند تفعيل الإعداد.
         If _settings.ProjectRequired AndAlso row.GetResolvedId("ProjectID") <= 0 Then
             For Each accountID In {parties.Item1, parties.Item2}
-                If accountID > 0 AndAlso VelratoAccountClassService.IsProfitAndLossAccount(accountID) Then
+                If accountID > 0 AndAlso SilaAccountClassService.IsProfitAndLossAccount(accountID) Then
                     row.AddError("Project", "هذا الإيصال على حساب إيرادات أو مصروفات ويلزمه مشروع.")
                     Exit For
                 End If
@@ -513,7 +513,7 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
 
         Dim context = request.Context
         ' Only rows that validated, with or without warnings, are saved.
-        Dim toSave = request.Rows.Where(Function(r) r.Status = VelratoImportRowStatus.Valid OrElse r.Status = VelratoImportRowStatus.Warning).ToList()
+        Dim toSave = request.Rows.Where(Function(r) r.Status = SilaImportRowStatus.Valid OrElse r.Status = SilaImportRowStatus.Warning).ToList()
         If toSave.Count = 0 Then Return SilaImportSaveResult.Fail("لا توجد أسطر صالحة للحفظ.")
 
         ' مفاتيح الحسابات الجديدة كما وافق عليها المستخدم في المعاينة.
@@ -593,7 +593,7 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
                                 chosenRate = CDec(parsedValue)
                             End If
 
-                            Dim payload As New VelratoReceiptImportDraft With {
+                            Dim payload As New SilaReceiptImportDraft With {
                                 .SheetId = _settings.SheetID,
                                 .SheetName = _settings.SheetName,
                                 .SheetTblNoName = _settings.TblNoName,
@@ -614,10 +614,10 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
                             ' Rows without a date take the configured default date.
                             If Not payload.DocumentDate.HasValue Then payload.DocumentDate = _settings.DefaultDate
 
-                            Dim saveReceiptResult = VelratoReceiptEntryService.SaveWebReceipt(connection, transaction, payload,
+                            Dim saveReceiptResult = SilaReceiptEntryService.SaveWebReceipt(connection, transaction, payload,
                                                                                           CInt(context.SaveUser), _settings.ShiftID, Nothing, False, Nothing)
                             newReceipts.Add(Tuple.Create(saveReceiptResult.EsalID, saveReceiptResult.DocumentNo, estimatedRow.GetText("Account") & If(estimatedRow.HasValue("AccountName"), " " & estimatedRow.GetText("AccountName"), ""), estimatedRow.GetDecimal("Amount", 0D)))
-                            result.RowResults.Add(New VelratoImportRowResult With {.ClientKey = estimatedRow.ClientKey, .Status = VelratoImportRowStatus.Saved, .EntityID = saveReceiptResult.EsalID, .Message = "إيصال رقم " & saveReceiptResult.DocumentNo})
+                            result.RowResults.Add(New SilaImportRowResult With {.ClientKey = estimatedRow.ClientKey, .Status = SilaImportRowStatus.Saved, .EntityID = saveReceiptResult.EsalID, .Message = "إيصال رقم " & saveReceiptResult.DocumentNo})
                         Next
 
                         ' This second check means a cancel after the last row still discards
@@ -641,7 +641,7 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
             Dim prefix = If(currentRow IsNot Nothing, "صف " & currentRow.RowNo.ToString(CultureInfo.InvariantCulture) & ": ", "")
             Dim failed = SilaImportSaveResult.Fail(prefix & ex.Message & " — لم يُحفظ أي إيصال ولا حساب.")
             If currentRow IsNot Nothing Then
-                failed.RowResults.Add(New VelratoImportRowResult With {.ClientKey = currentRow.ClientKey, .Status = VelratoImportRowStatus.Failed, .Message = ex.Message})
+                failed.RowResults.Add(New SilaImportRowResult With {.ClientKey = currentRow.ClientKey, .Status = SilaImportRowStatus.Failed, .Message = ex.Message})
             End If
             Return failed
         End Try
@@ -651,7 +651,7 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
         SavedReceipts.AddRange(newReceipts)
         ' The class cache is cleared so that newly created accounts are classified from current
         ' data.
-        If createdCount > 0 Then VelratoAccountClassService.ClearCache()
+        If createdCount > 0 Then SilaAccountClassService.ClearCache()
 
         result.Succeeded = True
         result.SavedCount = toSave.Count

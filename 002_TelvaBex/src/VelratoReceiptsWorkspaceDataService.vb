@@ -678,7 +678,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
             "WHERE ISNULL(s.Del,0)<>1 AND s.DocumentType IN (" & typeList & ")" &
             BuildSheetPermissionFilter("s.SheetID") & branchCondition &
             " ORDER BY " & If(branchOrderKey <> "0", branchOrderKey & ",", "") &
-            VelratoDocumentTypeNames.DisplayOrderSql("s.DocumentType") & ",s.SheetID"
+            SilaDocumentTypeNames.DisplayOrderSql("s.DocumentType") & ",s.SheetID"
 
         ' The key includes the user, type list, branch, permission stamp and branch condition. A
         ' change to any of them reads a fresh cache entry instead of a stale book list.
@@ -725,10 +725,10 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
         ' The four sections load at the same time, each with its own parameter list and error
         ' text.
         Dim sectionResults = Await Task.WhenAll(
-            VelratoWorkspaceSectionDataLoader.LoadAsync("Receipts.Metrics", metricsSql, QueryParameters(context), "تعذر تحميل مؤشرات الإيصالات.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync("Receipts.Trend", trendSql, QueryParameters(context), "تعذر تحميل الرسم البياني للإيصالات.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync("Receipts.PrimaryAnalysis", primarySql, QueryParameters(context), "تعذر تحميل تحليل الحسابات.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync("Receipts.SecondaryAnalysis", secondarySql, QueryParameters(context), "تعذر تحميل تحليل الخزائن والبنوك.", cancellationToken))
+            SilaWorkspaceSectionDataLoader.LoadAsync("Receipts.Metrics", metricsSql, QueryParameters(context), "تعذر تحميل مؤشرات الإيصالات.", cancellationToken),
+            SilaWorkspaceSectionDataLoader.LoadAsync("Receipts.Trend", trendSql, QueryParameters(context), "تعذر تحميل الرسم البياني للإيصالات.", cancellationToken),
+            SilaWorkspaceSectionDataLoader.LoadAsync("Receipts.PrimaryAnalysis", primarySql, QueryParameters(context), "تعذر تحميل تحليل الحسابات.", cancellationToken),
+            SilaWorkspaceSectionDataLoader.LoadAsync("Receipts.SecondaryAnalysis", secondarySql, QueryParameters(context), "تعذر تحميل تحليل الخزائن والبنوك.", cancellationToken))
         ' Stops here if cancellation was requested while the sections were loading.
         cancellationToken.ThrowIfCancellationRequested()
 

@@ -19,7 +19,7 @@ Public NotInheritable Class VelratoReferenceSession
     Friend Shared BranchOwner As IWin32Window
     Friend Shared OfflineRoot As Func(Of String) = Function() VelratoOfflineStore.DefaultRoot()
     Friend Shared LicenceGate As Func(Of SilaOfflineCompanyCard, SilaOfflineLicenceDecision) =
-        Function(company) VelratoOfflineDesk.CheckLicence(company)
+        Function(company) SilaOfflineDesk.CheckLicence(company)
 
     Private Sub New()
     End Sub
@@ -48,12 +48,12 @@ Public NotInheritable Class VelratoReferenceSession
 
     Private Shared Function EnterCore(ByVal ticket As SilaReferenceTicket) As VelratoReferenceEnterResult
         ' Activate below checks this again and refuses with the same status.
-        If VelratoReferenceMode.Active Then Return Refuse(VelratoReferenceEnterStatus.AlreadyActive, "active", FailedLine)
-        If ticket Is Nothing OrElse Not SilaReferenceTicket.IsCompanyKey(ticket.CompanyKey) OrElse Not VelratoOfflineActor.IsKnownActor(ticket.UserNo) Then Return Refuse(VelratoReferenceEnterStatus.CompanyUnknown, "ticket", CompanyUnknownLine)
+        If SilaReferenceMode.Active Then Return Refuse(VelratoReferenceEnterStatus.AlreadyActive, "active", FailedLine)
+        If ticket Is Nothing OrElse Not SilaReferenceTicket.IsCompanyKey(ticket.CompanyKey) OrElse Not SilaOfflineActor.IsKnownActor(ticket.UserNo) Then Return Refuse(VelratoReferenceEnterStatus.CompanyUnknown, "ticket", CompanyUnknownLine)
         Dim rootFolder As String = OfflineRoot()
         Dim copyFolder As String = SilaReferenceTicket.FolderOf(rootFolder, ticket.CompanyKey)
         ' The company key must match exactly, case-sensitively.
-        Dim company As SilaOfflineCompanyCard = VelratoOfflineLogin.ListProvisionedCompanies(rootFolder).Companies.FirstOrDefault(Function(c) String.Equals(c.CompanyKey, ticket.CompanyKey, StringComparison.Ordinal))
+        Dim company As SilaOfflineCompanyCard = SilaOfflineLogin.ListProvisionedCompanies(rootFolder).Companies.FirstOrDefault(Function(c) String.Equals(c.CompanyKey, ticket.CompanyKey, StringComparison.Ordinal))
         If company Is Nothing Then Return Refuse(VelratoReferenceEnterStatus.CompanyUnknown, "card", CompanyUnknownLine)
         Dim licence As SilaOfflineLicenceDecision = LicenceGate(company)
         ' A missing decision counts as a refusal. A fixed line is used when the decision carries
@@ -70,11 +70,11 @@ Public NotInheritable Class VelratoReferenceSession
         If Not verified.Success Then Return verified
         Dim facts As VelratoReferenceInfo = VelratoReferenceCatalog.Read(copyCs)
         If Not facts.Exists OrElse Not facts.IsUsable OrElse Not facts.AsOfUtc.HasValue Then Return Refuse(VelratoReferenceEnterStatus.CopyNotReady, "catalog", CopyNotReadyLine)
-        Dim offlineFacts As VelratoOfflineLicenceFacts = company.Licence
+        Dim offlineFacts As SilaOfflineLicenceFacts = company.Licence
         ' Activate runs before any module globals are set. A company card without licence facts
         ' passes Guid.Empty for both ids.
-        If Not VelratoReferenceMode.Activate(facts.AsOfUtc.Value, company.CompanyKey, company.DisplayName, If(offlineFacts Is Nothing, Guid.Empty, offlineFacts.BusinessId), If(offlineFacts Is Nothing, Guid.Empty, offlineFacts.AssociationId)) Then Return Refuse(VelratoReferenceEnterStatus.AlreadyActive, "active", FailedLine)
-        VelratoReferenceMode.UseLicenceAnswers(VelratoOfflineLogin.TryReadLicenceAnswers(copyFolder, ticket.CompanyKey))
+        If Not SilaReferenceMode.Activate(facts.AsOfUtc.Value, company.CompanyKey, company.DisplayName, If(offlineFacts Is Nothing, Guid.Empty, offlineFacts.BusinessId), If(offlineFacts Is Nothing, Guid.Empty, offlineFacts.AssociationId)) Then Return Refuse(VelratoReferenceEnterStatus.AlreadyActive, "active", FailedLine)
+        SilaReferenceMode.UseLicenceAnswers(SilaOfflineLogin.TryReadLicenceAnswers(copyFolder, ticket.CompanyKey))
         TelvaBexModule.ServerName = location.Server
         TelvaBexModule.DataBaseName = location.Database
         TelvaBexModule.SystemTypeName = TelvaBexModule.VelratoName
@@ -88,7 +88,7 @@ Public NotInheritable Class VelratoReferenceSession
         ' Refresh once so branch selection sees the loaded session, then again so the chosen
         ' branch takes effect.
         VelratoSessionContext.Refresh(0L)
-        If Not VelratoBranchSession.ChooseAfterLogin(BranchOwner) Then Return Refuse(VelratoReferenceEnterStatus.BranchCancelled, "branch", BranchCancelledLine)
+        If Not SilaBranchSession.ChooseAfterLogin(BranchOwner) Then Return Refuse(VelratoReferenceEnterStatus.BranchCancelled, "branch", BranchCancelledLine)
         VelratoSessionContext.Refresh(0L)
         Return New VelratoReferenceEnterResult() With {.Status = VelratoReferenceEnterStatus.Ok, .Reason = "ok", .AsOfUtc = facts.AsOfUtc, .GuardCheckMilliseconds = verified.GuardCheckMilliseconds, .GuardTablesChecked = verified.GuardTablesChecked}
     End Function
@@ -183,7 +183,7 @@ Public NotInheritable Class VelratoReferenceSession
         Dim groupFilter As String = " WHERE ISNULL(ProgGroupNo,0)=0"
         ' The administrator has no TblSecurity row. UserDt and UserDr stay Nothing, and readers
         ' must allow for that.
-        If VelratoOfflineActor.IsVelratoAdministrator(userNo) Then
+        If SilaOfflineActor.IsVelratoAdministrator(userNo) Then
             TelvaBexModule.UserDt = Nothing
             TelvaBexModule.UserDr = Nothing
             TelvaBexModule.UserCaption = "Administrator"
@@ -194,7 +194,7 @@ Public NotInheritable Class VelratoReferenceSession
             TelvaBexModule.UserDt = userDt
             TelvaBexModule.UserDr = userDt.Rows(0)
             TelvaBexModule.UserCaption = Convert.ToString(TelvaBexModule.UserDr("UserName"), CultureInfo.InvariantCulture).Trim()
-            VelratoLegacyPermissionProjection.Apply(TelvaBexModule.UserDr, userNo)
+            SilaLegacyPermissionProjection.Apply(TelvaBexModule.UserDr, userNo)
             ' Group 0 keeps the company-level filter.
             If Dec(TelvaBexModule.UserDr("GroupNo")) <> 0D Then
                 groupFilter = " WHERE ProgGroupNo=" & Dec(TelvaBexModule.UserDr("GroupNo")).ToString(CultureInfo.InvariantCulture)
@@ -216,7 +216,7 @@ Public NotInheritable Class VelratoReferenceSession
         If TelvaBexModule.ProgDr.Table.Columns.Contains("DocumentClassificationEnabled") AndAlso Dec(TelvaBexModule.ProgDr("ProgGroupNo")) <> 0D Then
             Using companyDt As DataTable = VelratoReadOnlyDataLoader.ExecuteDataTable("SELECT TOP(1) * FROM TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber", 30)
                 FrmLogin.ReplaceDbNullValues(companyDt)
-                VelratoDocumentClassification.ApplyCompanySetting(TelvaBexModule.ProgDr, If(companyDt.Rows.Count > 0, companyDt.Rows(0), Nothing))
+                SilaDocumentClassification.ApplyCompanySetting(TelvaBexModule.ProgDr, If(companyDt.Rows.Count > 0, companyDt.Rows(0), Nothing))
             End Using
         End If
 

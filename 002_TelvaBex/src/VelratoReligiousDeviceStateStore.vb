@@ -194,7 +194,7 @@ Public NotInheritable Class VelratoReligiousDeviceStateStore
         If Not File.Exists(pathValue) Then Return Nothing
 
         Try
-            Dim state = JsonConvert.DeserializeObject(Of VelratoReligiousDeviceState)(File.ReadAllText(pathValue, Encoding.UTF8), VelratoReligiousJson.Settings)
+            Dim state = JsonConvert.DeserializeObject(Of VelratoReligiousDeviceState)(File.ReadAllText(pathValue, Encoding.UTF8), SilaReligiousJson.Settings)
             If state Is Nothing Then Return Nothing
             EnsureCollections(state)
             Return state
@@ -233,7 +233,7 @@ Public NotInheritable Class VelratoReligiousDeviceStateStore
         Dim temporaryPath As String = Path.Combine(ContextDirectory, "device-state.json." & Guid.NewGuid().ToString("N") & ".tmp")
 
         Try
-            Dim content As String = JsonConvert.SerializeObject(state, Formatting.Indented, VelratoReligiousJson.Settings)
+            Dim content As String = JsonConvert.SerializeObject(state, Formatting.Indented, SilaReligiousJson.Settings)
             WriteUtf8WithFlush(temporaryPath, content)
 
             If File.Exists(StatePath) Then

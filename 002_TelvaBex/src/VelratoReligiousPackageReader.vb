@@ -50,7 +50,7 @@ Public NotInheritable Class VelratoReligiousPackageReader
             ' The signature covers the manifest bytes exactly as stored, so reformatting or
             ' re-serializing manifest.json breaks verification. KeyId picks the key from
             ' publicKeys.
-            VelratoReligiousSignatureVerifier.Verify(manifestBytes, signatureBytes, manifest.KeyId, publicKeys)
+            SilaReligiousSignatureVerifier.Verify(manifestBytes, signatureBytes, manifest.KeyId, publicKeys)
             Dim payloads = LoadAndVerifyPayloads(archive, manifest)
             Return BuildPackage(manifest, payloads)
         End Using
@@ -214,7 +214,7 @@ Public NotInheritable Class VelratoReligiousPackageReader
         Dim hijri = DeserializeOptionalList(Of SilaReligiousHijriDay)(payloads, "hijri.json")
         Dim content = DeserializeOptionalList(Of SilaReligiousContentItem)(payloads, "content.json")
         Dim rules = DeserializeOptionalList(Of SilaReligiousOccasionRule)(payloads, "rules.json")
-        Dim reminders = DeserializeOptionalList(Of VelratoReligiousAdvanceReminderRule)(payloads, "reminders.json")
+        Dim reminders = DeserializeOptionalList(Of SilaReligiousAdvanceReminderRule)(payloads, "reminders.json")
         Dim prayerDays As New Dictionary(Of String, SilaReligiousCalendarDay)(StringComparer.OrdinalIgnoreCase)
         ' Any listed path under "prayers/" ending in .json counts, including nested folders.
         For Each payload In payloads
@@ -241,7 +241,7 @@ Public NotInheritable Class VelratoReligiousPackageReader
         Dim package = New SilaReligiousPackage(manifest, cities, prayerDays, hijri, content, rules, reminders)
         ' Validation runs on the fully assembled package. All errors are reported together, joined
         ' by " | ".
-        Dim errors = VelratoReligiousPackageValidator.Validate(package)
+        Dim errors = SilaReligiousPackageValidator.Validate(package)
         If errors.Count > 0 Then
             Throw New InvalidDataException("Religious package validation failed: " & String.Join(" | ", errors))
         End If
@@ -262,7 +262,7 @@ Public NotInheritable Class VelratoReligiousPackageReader
         Return New SilaReligiousCalendarDay With {
             .CityCode = cityCode,
             .GregorianDate = gregorian.Date,
-            .Times = New VelratoReligiousPrayerTimes With {
+            .Times = New SilaReligiousPrayerTimes With {
                 .Fajr = ParseTime(record.Fajr, "Fajr"),
                 .Sunrise = ParseTime(record.Sunrise, "Sunrise"),
                 .Dhuhr = ParseTime(record.Dhuhr, "Dhuhr"),
@@ -312,7 +312,7 @@ Public NotInheritable Class VelratoReligiousPackageReader
     Private Shared Function Deserialize(Of T)(bytes As Byte(), pathValue As String) As T
         Try
             Return JsonConvert.DeserializeObject(Of T)(
-                Encoding.UTF8.GetString(bytes), VelratoReligiousJson.Settings)
+                Encoding.UTF8.GetString(bytes), SilaReligiousJson.Settings)
         Catch ex As JsonException
             Throw New InvalidDataException("Invalid JSON payload: " & pathValue, ex)
         End Try

@@ -174,7 +174,7 @@ Public NotInheritable Class VelratoReligiousRuntimeService
         ' replaces it in memory.
         _emergencyNotificationsDisabled = _deviceState.EmergencyReligiousNotificationsDisabled
 
-        Dim publicKeys = VelratoReligiousTrustedKeys.GetPublicKeys()
+        Dim publicKeys = SilaReligiousTrustedKeys.GetPublicKeys()
         _packageService = New SilaReligiousPackageService(
             _stateStore,
             publicKeys,
@@ -182,10 +182,10 @@ Public NotInheritable Class VelratoReligiousRuntimeService
             AllowDevelopmentPackages(),
             GetClientVersion(),
             Nothing,
-            AddressOf VelratoReligiousEmbeddedBootstrap.OpenStream)
+            AddressOf SilaReligiousEmbeddedBootstrap.OpenStream)
         ' Company settings are still the defaults here because LoadCompanySettingsAsync only
         ' starts at the end of this method.
-        Await _packageService.InitializeAsync(New VelratoReligiousCompanyContext With {
+        Await _packageService.InitializeAsync(New SilaReligiousCompanyContext With {
             .ApplicationName = _applicationName,
             .ServerName = _serverName,
             .DatabaseName = _databaseName,
@@ -271,7 +271,7 @@ Public NotInheritable Class VelratoReligiousRuntimeService
         Dim packageService = _packageService
         Dim settings = EffectiveSettings
         ' Any offset passed in is normalised to +02:00 before the day is selected.
-        Dim snapshot = If(packageService Is Nothing, VelratoReligiousSnapshotFactory.Create(Nothing, Nothing, libyaNow.ToOffset(LibyaOffset)),
+        Dim snapshot = If(packageService Is Nothing, SilaReligiousSnapshotFactory.Create(Nothing, Nothing, libyaNow.ToOffset(LibyaOffset)),
                           packageService.GetDaySnapshot(settings.CityCode, libyaNow.ToOffset(LibyaOffset)))
         Dim schedulerDiagnostic As String
         SyncLock _syncRoot
@@ -327,7 +327,7 @@ Public NotInheritable Class VelratoReligiousRuntimeService
         Dim cityCodes = Cities.Select(Function(item) item.Code)
         ' Device state is re-read from the store. The city codes come from the active package so
         ' the resolver can check the chosen city against them.
-        Dim resolved = VelratoReligiousSettingsResolver.Resolve(_companySettings, _stateStore.Load(), cityCodes)
+        Dim resolved = SilaReligiousSettingsResolver.Resolve(_companySettings, _stateStore.Load(), cityCodes)
         SyncLock _syncRoot
             _effectiveSettings = resolved
         End SyncLock
@@ -446,7 +446,7 @@ Public NotInheritable Class VelratoReligiousRuntimeService
             If result.Updated Then
                 ' The package service is reloaded so the new package's cities and content replace
                 ' the old ones before settings are resolved again.
-                Await _packageService.InitializeAsync(New VelratoReligiousCompanyContext With {
+                Await _packageService.InitializeAsync(New SilaReligiousCompanyContext With {
                     .ApplicationName = _applicationName,
                     .ServerName = _serverName,
                     .DatabaseName = _databaseName,

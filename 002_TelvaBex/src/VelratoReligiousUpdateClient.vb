@@ -85,7 +85,7 @@ Public NotInheritable Class VelratoReligiousUpdateClient
                     ' The signature covers the exact downloaded bytes, and it is checked before
                     ' any field is trusted. The key id comes from the not-yet-verified manifest
                     ' and only selects which key to try.
-                    VelratoReligiousSignatureVerifier.Verify(manifestBytes, signatureBytes, manifest.KeyId, _publicKeys)
+                    SilaReligiousSignatureVerifier.Verify(manifestBytes, signatureBytes, manifest.KeyId, _publicKeys)
                     ' This also replaces null lists with empty ones. SelectCandidate,
                     ' TryApplyRollback and ValidateDownloadedPackage depend on that.
                     ValidateRemoteManifest(manifest)
@@ -326,7 +326,7 @@ Public NotInheritable Class VelratoReligiousUpdateClient
             ' The strict decoder throws on invalid UTF-8 bytes. That exception is not a
             ' JsonException, so it passes through unwrapped. A literal "null" document gives
             ' Nothing.
-            Dim manifest = JsonConvert.DeserializeObject(Of VelratoReligiousRemoteManifest)(New UTF8Encoding(False, True).GetString(bytes), VelratoReligiousJson.Settings)
+            Dim manifest = JsonConvert.DeserializeObject(Of VelratoReligiousRemoteManifest)(New UTF8Encoding(False, True).GetString(bytes), SilaReligiousJson.Settings)
             If manifest Is Nothing Then Throw New InvalidDataException("Remote religious manifest is empty.")
             Return manifest
         Catch ex As JsonException

@@ -1,6 +1,6 @@
 ''' <summary>سجل موصولات مصادر البيانات — يجمع المزوّدات النشطة ويقدّم الكتالوج والـ Describe.</summary>
 Friend NotInheritable Class VelratoReportDatasetRegistry
-    Private Shared ReadOnly Providers As SilaReportDatasetProvider() = {New VelratoInvoiceHeadersProvider(), New VelratoInvoiceLinesProvider(), New VelratoReceiptsProvider(), New VelratoTrialBalanceProvider(), New VelratoAccountStatementProvider(), New VelratoReportAccountBalancesProvider(), New VelratoJournalLinesProvider(), New VelratoItemStockProvider()}
+    Private Shared ReadOnly Providers As SilaReportDatasetProvider() = {New SilaInvoiceHeadersProvider(), New SilaInvoiceLinesProvider(), New SilaReceiptsProvider(), New SilaTrialBalanceProvider(), New SilaAccountStatementProvider(), New SilaReportAccountBalancesProvider(), New SilaJournalLinesProvider(), New VelratoItemStockProvider()}
 
     Private Sub New()
     End Sub

@@ -86,7 +86,7 @@ Public NotInheritable Class VelratoReportDefinition
         ' Only argument, cast, format and overflow exceptions become the single generic
         ' message here; any other exception propagates to the caller.
         Try
-            VelratoReportStudioPolicy.ValidateEnvelope(json, errors)
+            SilaReportStudioPolicy.ValidateEnvelope(json, errors)
             If errors.Count > 0 Then Return SilaReportDefinitionResult.Fail(Nothing, errors)
             Return ParseCore(json)
         Catch ex As Exception When TypeOf ex Is ArgumentException OrElse
@@ -236,7 +236,7 @@ Public NotInheritable Class VelratoReportDefinition
                 If d.SourceKind = "catalog" Then
                     errors.Add("هذا المصدر يقرأ السنة الحالية فقط.")
                 Else
-                    Dim ys = VelratoReportStudioYears.ParseYears(source, errors)
+                    Dim ys = SilaReportStudioYears.ParseYears(source, errors)
                     d.Years.AddRange(ys.Years)
                     d.AllYears = ys.AllYears
                 End If

@@ -18,7 +18,7 @@ Friend NotInheritable Class VelratoReportDesignDataSource
     Public Shared Function Build(reportName As String, documentType As Integer) As DesignSource
         Dim result As New DesignSource()
         Try
-            Dim info = VelratoReportFieldCatalog.FindReport(reportName)
+            Dim info = SilaReportFieldCatalog.FindReport(reportName)
             ' An unknown report name returns Table as Nothing, HasRealRow as False and an empty
             ' StatusText, so the designer falls back to the catalog.
             If info Is Nothing Then Return result
@@ -67,7 +67,7 @@ Friend NotInheritable Class VelratoReportDesignDataSource
         Return New QueryPair() With _
         { _
             .LatestIdSql = "SELECT TOP (1) FatoraID FROM TblFatora WHERE DocumentType=" & documentType.ToString(CultureInfo.InvariantCulture) & " AND ISNULL(Del,0)<>1 AND ISNULL(DocumentWait,0)<>1 ORDER BY IDNumber DESC", _
-            .Builder = Function(id) VelratoFatoraPrintQueryBuilder.BuildFatoraPrintQuery("", id, documentType, "AND (HideRow=0 OR HideRow IS NULL)", True) _
+            .Builder = Function(id) SilaFatoraPrintQueryBuilder.BuildFatoraPrintQuery("", id, documentType, "AND (HideRow=0 OR HideRow IS NULL)", True) _
         }
     End Function
 

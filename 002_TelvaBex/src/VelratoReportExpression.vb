@@ -67,12 +67,12 @@ Public MustInherit Class VelratoReportExpression
                 Return Nothing
             End If
             ' Field names are trimmed and cut to 80 characters.
-            Return New VelratoReportFieldExpression(VelratoReportText.TrimTo(field, 80))
+            Return New SilaReportFieldExpression(VelratoReportText.TrimTo(field, 80))
         End If
 
         If literal.HasValue Then
             If obj.Count <> 1 Then errors.Add("عقدة القيمة لا تقبل خصائص إضافية.")
-            Return New VelratoReportLiteralExpression(literal.Value)
+            Return New SilaReportLiteralExpression(literal.Value)
         End If
 
         ' Operator names are case-sensitive, so "Add" is rejected.
@@ -90,7 +90,7 @@ Public MustInherit Class VelratoReportExpression
         Dim left = ParseSide(obj("left"), depth + 1, nodeCount, errors)
         Dim right = ParseSide(obj("right"), depth + 1, nodeCount, errors)
         If left Is Nothing OrElse right Is Nothing Then Return Nothing
-        Return New VelratoReportBinaryExpression(op, left, right)
+        Return New SilaReportBinaryExpression(op, left, right)
     End Function
 
     ' String and Boolean operands are rejected before recursion; an operand must be an object

@@ -234,7 +234,7 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
             ' result.
             Return ToolReply.Fail(reply.ToString())
         End If
-        Dim run = VelratoReportStudio.Run(turn.Context, definition, turn.Token)
+        Dim run = SilaReportStudio.Run(turn.Context, definition, turn.Token)
         If run Is Nothing OrElse Not run.Ok Then
             Return ToolReply.Fail(If(run Is Nothing OrElse String.IsNullOrWhiteSpace(run.Message), "تعذر تشغيل التقرير.", run.Message))
         End If
@@ -273,7 +273,7 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
         Dim [from] As Date, [to] As Date
         Dim periodProblem = PeriodOf(turn, TryCast(input("period"), Newtonsoft.Json.Linq.JObject), source, [from], [to])
         If periodProblem IsNot Nothing Then Return ToolReply.Fail(periodProblem)
-        Dim result = VelratoReportStudioPackRunner.Execute(turn.Context, sql, [from], [to], QueryTimeoutSeconds, turn.Token)
+        Dim result = SilaReportStudioPackRunner.Execute(turn.Context, sql, [from], [to], QueryTimeoutSeconds, turn.Token)
         If Not result.Ok Then Return ToolReply.Fail(result.Message)
         Dim definition As New Newtonsoft.Json.Linq.JObject From {
             {"v", 1}, {"title", If(purpose = "", "تحليل", purpose)}, {"source", source}}
@@ -385,7 +385,7 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
                   " ORDER BY value"
         Dim [to] = Date.Today
         ' Values are read only from the two years ending today.
-        Dim result = VelratoReportStudioPackRunner.Execute(turn.Context, sql, [to].AddYears(-2), [to], QueryTimeoutSeconds, turn.Token)
+        Dim result = SilaReportStudioPackRunner.Execute(turn.Context, sql, [to].AddYears(-2), [to], QueryTimeoutSeconds, turn.Token)
         If Not result.Ok Then Return ToolReply.Fail(result.Message)
         ' Null values are dropped. This tool never changes the turn's last result.
         Dim values = result.Table.Rows.Cast(Of Data.DataRow)() _
@@ -427,14 +427,14 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
         ' The question is passed through PlainText and capped at 300 characters. Choices are
         ' the first four non-empty strings, each capped at 80 characters and used as both
         ' label and value.
-        Dim question = Truncate(VelratoReportStudioNarrative.PlainText(If(input.Value(Of String)("question"), "")).Trim(), 300)
+        Dim question = Truncate(SilaReportStudioNarrative.PlainText(If(input.Value(Of String)("question"), "")).Trim(), 300)
         If question = "" Then Return ToolReply.Fail("question مطلوب.")
         Dim outcome As New VelratoReportStudioAnalystOutcome() With {.Kind = "question", .Message = question}
         Dim choices = TryCast(input("choices"), Newtonsoft.Json.Linq.JArray)
         If choices IsNot Nothing Then
             For Each choice In choices.Where(Function(c) c.Type = Newtonsoft.Json.Linq.JTokenType.String) _
                                     .Select(Function(c) CStr(c).Trim()).Where(Function(c) c <> "").Take(4)
-                Dim text = Truncate(VelratoReportStudioNarrative.PlainText(choice), 80)
+                Dim text = Truncate(SilaReportStudioNarrative.PlainText(choice), 80)
                 outcome.Choices.Add(New Newtonsoft.Json.Linq.JObject From {
                     {"label", text}, {"value", text}})
             Next
@@ -490,7 +490,7 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
         Dim findings = (If(input.Value(Of String)("findings"), "")).Trim()
         ' The findings are checked against the last table, and a failure goes back to the
         ' model. Empty findings still pass through Fill and remove the narrative.
-        Dim narrative = VelratoReportStudioNarrative.Fill(findings, turn.LastTable, turn.LastComplete, turn.LastAutoTotals, CStr(definition("title")))
+        Dim narrative = SilaReportStudioNarrative.Fill(findings, turn.LastTable, turn.LastComplete, turn.LastAutoTotals, CStr(definition("title")))
         If Not narrative.Ok Then Return ToolReply.Fail(narrative.Problem)
         If findings <> "" Then
             definition("narrative") = findings
@@ -529,8 +529,8 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
             Try
                 ' Validate receives a copy, so whatever it does to the object does not reach
                 ' the definition that is run and returned.
-                VelratoReportStudioService.Validate(turn.Context, CType(definition.DeepClone(), Newtonsoft.Json.Linq.JObject))
-                run = VelratoReportStudio.Run(turn.Context, definition, turn.Token)
+                SilaReportStudioService.Validate(turn.Context, CType(definition.DeepClone(), Newtonsoft.Json.Linq.JObject))
+                run = SilaReportStudio.Run(turn.Context, definition, turn.Token)
             Catch ex As OperationCanceledException
                 Throw
             Catch ex As Exception When TypeOf ex Is ArgumentException OrElse TypeOf ex Is InvalidOperationException OrElse TypeOf ex Is UnauthorizedAccessException
@@ -602,7 +602,7 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
         Dim columns As New Newtonsoft.Json.Linq.JArray()
         For Each column As Data.DataColumn In table.Columns
             Dim entry As New Newtonsoft.Json.Linq.JObject From {{"key", column.ColumnName}}
-            If VelratoReportStudioNarrative.IsNumeric(column) Then
+            If SilaReportStudioNarrative.IsNumeric(column) Then
                 entry("type") = "number"
                 Dim values = table.Rows.Cast(Of Data.DataRow)().Where(Function(r) Not r.IsNull(column)) _
                     .Select(Function(r) Convert.ToDecimal(r(column), Globalization.CultureInfo.InvariantCulture)).ToList()
@@ -665,7 +665,7 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
                 awareness.AppendLine()
                 awareness.AppendLine(VelratoAiEngine.Knowledge("VELRATO_STUDIO_ANALYST.md"))
                 awareness.AppendLine()
-                awareness.AppendLine(VelratoReportStudioPacks.Dictionary())
+                awareness.AppendLine(SilaReportStudioPacks.Dictionary())
                 _static = awareness.ToString().Trim()
             End If
             Return _static
@@ -708,14 +708,14 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
         ' The stopwatch starts before the input checks, so ElapsedMs covers setup, quota
         ' checks, all model calls and the final delivery.
         Dim elapsed = Stopwatch.StartNew()
-        Dim ai = VelratoReportStudioService.DemandAi(context)
+        Dim ai = SilaReportStudioService.DemandAi(context)
         ' Empty or overlong requests throw to the caller instead of returning an outcome.
         If String.IsNullOrWhiteSpace(prompt) Then Throw New ArgumentException("اكتب طلبك أولًا.")
         If prompt.Length > MaxPromptLength Then Throw New ArgumentException("الطلب أطول من المسموح؛ اختصره.")
         Dim turn As New Turn() With {
             .Context = context, .Prompt = prompt.Trim(), .Current = current, .Progress = progress, .Token = token}
         Report(turn, "يفهم الطلب…")
-        Dim catalogue = VelratoReportStudioService.Catalog(context)
+        Dim catalogue = SilaReportStudioService.Catalog(context)
         ' These catalogue sections are removed before the catalogue is written into the system
         ' prompt.
         catalogue.Remove("sharing")
@@ -731,15 +731,15 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
         Dim notes As String
         ' Route resolution, the quota decision, the year start and the pack notes are all read
         ' inside the actor scope.
-        Using VelratoReportStudioService.EnterActor(context)
+        Using SilaReportStudioService.EnterActor(context)
             ' Admin mode needs a resolved route. Otherwise the quota decision must allow
             ' execution, and its client id and lite flag are kept for usage registration and
             ' model choice.
             If ai.AiMode = "admin" Then
-                adminRoute = VelratoAiAdminCredential.ResolveRoute()
+                adminRoute = SilaAiAdminCredential.ResolveRoute()
                 If adminRoute Is Nothing Then Throw New InvalidOperationException("وضع الإدارة غير مهيأ على هذا الجهاز.")
             Else
-                Dim decision = VelratoAiQuotaService.EvaluateExecution("", logContext, turn.Prompt)
+                Dim decision = SilaAiQuotaService.EvaluateExecution("", logContext, turn.Prompt)
                 If decision Is Nothing OrElse Not decision.CanExecute OrElse decision.IsBlocked OrElse decision.IsAiDisabled Then
                     Throw New VelratoAiQuotaException(If(decision Is Nothing, "تعذر التحقق من الحصة.", decision.MessageText), "studio_quota", Nothing)
                 End If
@@ -753,7 +753,7 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
                 If yearStart.HasValue Then turn.YearStart = yearStart.Value
             Catch
             End Try
-            notes = VelratoReportStudioPacks.UserNotes(context)
+            notes = SilaReportStudioPacks.UserNotes(context)
         End Using
         GroundCurrent(turn)
         ' Non-admin users limited to lite use get the lighter model, and everyone else gets
@@ -766,7 +766,7 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
         ' definition (or null) and, only when non-empty, the normalized history.
         Dim carrier As New Newtonsoft.Json.Linq.JObject From {
             {"request", turn.Prompt}, {"current_definition", If(current Is Nothing, Newtonsoft.Json.Linq.JValue.CreateNull(), CType(current.DeepClone(), Newtonsoft.Json.Linq.JToken))}}
-        Dim prior = VelratoReportStudioService.NormalizeHistory(history)
+        Dim prior = SilaReportStudioService.NormalizeHistory(history)
         If prior.Count > 0 Then carrier("history") = prior
         history_.Add(New Newtonsoft.Json.Linq.JObject From {
             {"role", "user"}, {"content", New Newtonsoft.Json.Linq.JArray(VelratoAiEngine.TextBlock(carrier.ToString(Newtonsoft.Json.Formatting.None)))}})
@@ -803,7 +803,7 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
                     ' Calls and cost are counted even when the reply failed, because the call
                     ' was still billed.
                     outcome.ModelCalls += 1 : outcome.CostUsd += reply.CostUsd
-                    VelratoReportStudioService.RegisterGenerateUsage(reply, ai, clientID, liteOnly, turn.Prompt, logContext)
+                    SilaReportStudioService.RegisterGenerateUsage(reply, ai, clientID, liteOnly, turn.Prompt, logContext)
                     If Not reply.Succeeded Then
                         Dim errorCode = If(reply.ErrorCode, "")
                         ' Error codes starting with "budget_" get the budget text with its
@@ -878,7 +878,7 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
             Else
                 final = New VelratoReportStudioAnalystOutcome() With {
                     .Kind = "message",
-                    .Message = If(budgetNote, If(leadText <> "" AndAlso Not Text.RegularExpressions.Regex.IsMatch(leadText, "[0-9٠-٩]"), VelratoReportStudioNarrative.PlainText(leadText), NothingText))}
+                    .Message = If(budgetNote, If(leadText <> "" AndAlso Not Text.RegularExpressions.Regex.IsMatch(leadText, "[0-9٠-٩]"), SilaReportStudioNarrative.PlainText(leadText), NothingText))}
             End If
         End If
         ' The budget note is appended only to a result message. Message outcomes already carry
@@ -887,7 +887,7 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
         final.ModelCalls = outcome.ModelCalls
         final.CostUsd = outcome.CostUsd
         final.ToolCalls = turn.ToolCalls
-        VelratoReportStudioService.ReconfirmAi(context, ai.AiMode)
+        SilaReportStudioService.ReconfirmAi(context, ai.AiMode)
         final.ElapsedMs = elapsed.ElapsedMilliseconds
         Log(context, turn, final)
         Return final
@@ -899,7 +899,7 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
     ''' </summary>
     Private Shared Function CleanLead(turn As Turn, lead As String, fallback As String) As String
         If String.IsNullOrWhiteSpace(lead) Then Return fallback
-        Dim narrative = VelratoReportStudioNarrative.Fill(Truncate(lead, 1500), turn.LastTable, turn.LastComplete,
+        Dim narrative = SilaReportStudioNarrative.Fill(Truncate(lead, 1500), turn.LastTable, turn.LastComplete,
                                                        turn.LastAutoTotals, turn.Prompt)
         Return If(narrative.Ok AndAlso narrative.Text <> "", narrative.Text, fallback)
     End Function
@@ -959,7 +959,7 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
     ''' </summary>
     Private Shared Sub Log(context As VelratoReportStudioContext, turn As Turn, outcome As VelratoReportStudioAnalystOutcome)
         Try
-            VelratoAiRuntimeLogger.WriteRuntimeEvent("STUDIO_ANALYST_TURN", "", New Dictionary(Of String, Object) From {
+            SilaAiRuntimeLogger.WriteRuntimeEvent("STUDIO_ANALYST_TURN", "", New Dictionary(Of String, Object) From {
                 {"user_no", context.Actor}, {"kind", outcome.Kind}, {"model_calls", outcome.ModelCalls},
                 {"tool_calls", outcome.ToolCalls}, {"cost_usd", outcome.CostUsd}, {"elapsed_ms", outcome.ElapsedMs},
                 {"query", turn.LastIsQuery}, {"rows", If(turn.LastTable Is Nothing, 0, turn.LastTable.Rows.Count)}})

@@ -119,7 +119,7 @@ Friend NotInheritable Class VelratoReportStudioArchives
             End If
             Dim generation As String = VelratoPermissionEvaluator.GenerationForReader(archiveSource, parent.Actor)
             If generation Is Nothing Then Return VelratoReportStudioContext.DenyArchiveUser(archive.FiscalYear)
-            Dim userRow As DataRow = VelratoPermissionDiagnostics.LoadLegacyRow(parent.Actor, archiveSource)
+            Dim userRow As DataRow = SilaPermissionDiagnostics.LoadLegacyRow(parent.Actor, archiveSource)
             Dim snapshot As SilaPermissionSnapshot = VelratoPermissionEvaluator.SnapshotForSource(parent.Actor, archiveSource, generation)
             ' The snapshot must load from an available store and belong to the same user, or the
             ' session is denied.
@@ -133,8 +133,8 @@ Friend NotInheritable Class VelratoReportStudioArchives
             ' The two permission checks run after Current holds the archive's user row, program
             ' row and branch. Their results are copied to locals so they stay valid after the
             ' scope ends.
-            Using context = VelratoExecutionUserContext.BeginIsolatedScope()
-                Dim execution As VelratoExecutionUserContext = VelratoExecutionUserContext.Current
+            Using context = SilaExecutionUserContext.BeginIsolatedScope()
+                Dim execution As SilaExecutionUserContext = SilaExecutionUserContext.Current
                 execution.User = parent.Actor.ToString(CultureInfo.InvariantCulture)
                 execution.UserDr = userRow
                 ' The program row is set only when one was loaded, so an empty table never

@@ -16,7 +16,7 @@ Friend NotInheritable Class VelratoReportStudioCatalog
     Friend Shared Function Entries(context As VelratoReportStudioContext) As JArray
         Dim result As New JArray()
         If Not context.IsWeb Then Return VelratoWebPrints.StudioNativeCatalog(context)
-        VelratoReportStudioService.Demand(context)
+        SilaReportStudioService.Demand(context)
         Using connection As New SqlConnection(context.Source)
             connection.Open()
             ' The session key is set on this same connection before the SELECT, because the view
@@ -55,7 +55,7 @@ Friend NotInheritable Class VelratoReportStudioCatalog
             Next
         End Using
         ' Rights are demanded again before the appended entries are built.
-        VelratoReportStudioService.Demand(context)
+        SilaReportStudioService.Demand(context)
         For Each item As JObject In VelratoWebPrints.StudioNativeStatementEntries(context)
             result.Add(item)
         Next
@@ -115,10 +115,10 @@ Friend NotInheritable Class VelratoReportStudioCatalog
     ''' provenance.
     ''' </summary>
     Friend Shared Function Run(context As VelratoReportStudioContext, definition As VelratoReportDefinition, token As Threading.CancellationToken) As VelratoReportRunResult
-        VelratoReportStudioService.Demand(context)
+        SilaReportStudioService.Demand(context)
         Dim datasetMetadata = Metadata(Entry(context, definition.SourceKey))
         Dim errors As New List(Of String)
-        If Not VelratoReportStudio.Validate(definition, datasetMetadata, errors) Then Throw New ArgumentException(String.Join(" | ", errors))
+        If Not SilaReportStudio.Validate(definition, datasetMetadata, errors) Then Throw New ArgumentException(String.Join(" | ", errors))
         ' The params are cloned so the resolved period dates never alter definition.Params.
         Dim resolvedParams = CType(definition.Params.DeepClone(), JObject)
         If definition.Period IsNot Nothing Then
@@ -160,8 +160,8 @@ Friend NotInheritable Class VelratoReportStudioCatalog
         token.ThrowIfCancellationRequested()
         ' Rights are checked again after loading, so data is not materialized for a session that
         ' lost access meanwhile.
-        VelratoReportStudioService.Demand(context)
-        Dim materialized = VelratoReportStudio.Materialize(definition, datasetMetadata, report.Raw, Not report.Truncated)
+        SilaReportStudioService.Demand(context)
+        Dim materialized = SilaReportStudio.Materialize(definition, datasetMetadata, report.Raw, Not report.Truncated)
         materialized.Json("preview")("provenance") = New JObject(
             New JProperty("native_report_key", definition.SourceKey),
             New JProperty("resolved_params", resolvedParams),

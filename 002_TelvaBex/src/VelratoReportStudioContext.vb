@@ -213,7 +213,7 @@ Public NotInheritable Class VelratoReportStudioContext
             ' exactly that generation. A Nothing generation denies.
             Dim generation As String = VelratoPermissionEvaluator.GenerationForReader(source, current)
             If generation Is Nothing Then Return Deny("تعذر تثبيت جيل الصلاحيات.")
-            Dim userRow As DataRow = VelratoPermissionDiagnostics.LoadLegacyRow(current, source)
+            Dim userRow As DataRow = SilaPermissionDiagnostics.LoadLegacyRow(current, source)
             Dim authority As SilaPermissionSnapshot = VelratoPermissionEvaluator.SnapshotForSource(current, source, generation)
             ' A snapshot that failed to load, came from an unavailable store, or belongs to
             ' another user number is rejected rather than used.
@@ -228,8 +228,8 @@ Public NotInheritable Class VelratoReportStudioContext
             ' The isolated scope makes the availability and ShowAllBranches evaluations see
             ' this user, settings copy and branch instead of whatever the thread carried.
             ' Leaving the Using ends it.
-            Using VelratoExecutionUserContext.BeginIsolatedScope()
-                With VelratoExecutionUserContext.Current
+            Using SilaExecutionUserContext.BeginIsolatedScope()
+                With SilaExecutionUserContext.Current
                     .User = current.ToString(Globalization.CultureInfo.InvariantCulture)
                     .UserDr = userRow
                     .ProgDt = prog
@@ -299,7 +299,7 @@ Public NotInheritable Class VelratoReportStudioContext
             End Using
             Dim authority As VelratoAiArtifactAuthority.Snapshot = VelratoAiArtifactAuthority.Capture(source, current, sessionId)
             Dim user As VelratoWebPrints.PrintUser = VelratoWebPrints.LoadPrintUser(source, current)
-            Dim userRow As DataRow = VelratoPermissionDiagnostics.LoadLegacyRow(current, source)
+            Dim userRow As DataRow = SilaPermissionDiagnostics.LoadLegacyRow(current, source)
             Dim generation As String = VelratoPermissionEvaluator.GenerationForReader(source, current)
             Dim permissionAuthority As SilaPermissionSnapshot = VelratoPermissionEvaluator.SnapshotForSource(current, source, generation)
             If permissionAuthority Is Nothing OrElse permissionAuthority.LoadFailed OrElse
@@ -311,8 +311,8 @@ Public NotInheritable Class VelratoReportStudioContext
             Dim prog As DataTable = user.Prog.Table.Clone()
             prog.ImportRow(user.Prog)
             Dim currencyAccess As Boolean = False
-            Using VelratoExecutionUserContext.BeginIsolatedScope()
-                With VelratoExecutionUserContext.Current
+            Using SilaExecutionUserContext.BeginIsolatedScope()
+                With SilaExecutionUserContext.Current
                     .User = current.ToString(Globalization.CultureInfo.InvariantCulture)
                     .UserDr = userRow
                     .ProgDt = prog

@@ -19,14 +19,14 @@ Friend NotInheritable Class VelratoReportStudioEntityResolution
         Return masked
     End Function
     Friend Shared Function Resolve(context As VelratoReportStudioContext, prompt As String, current As JObject, definition As JObject) As JObject
-        VelratoReportStudioService.Demand(context) : CanonicalDefaults(definition)
+        SilaReportStudioService.Demand(context) : CanonicalDefaults(definition)
         ' parameters points into definition itself, so every change below alters the caller's
         ' object. original has its identifier values nulled before validation, so this first check
         ' does not depend on names that are still unresolved.
         Dim parameters = DirectCast(definition("source")("params"), JObject), original = DirectCast(definition.DeepClone(), JObject)
         For Each item In DirectCast(original("source")("params"), JObject).Properties().ToList() : If IsIdentifier(item.Name) Then item.Value = JValue.CreateNull()
         Next
-        Dim definitionData = VelratoReportStudioService.Validate(context, original), data As JObject = Nothing
+        Dim definitionData = SilaReportStudioService.Validate(context, original), data As JObject = Nothing
         If current IsNot Nothing Then
             Dim parsed = VelratoReportDefinition.Parse(current)
             ' Ids are carried over from the current definition only when it parses and has the
@@ -88,7 +88,7 @@ Friend NotInheritable Class VelratoReportStudioEntityResolution
         Next
         ' The whole definition is validated after resolution, and permissions are checked again
         ' before returning.
-        VelratoReportStudioService.Validate(context, definition) : VelratoReportStudioService.Demand(context)
+        SilaReportStudioService.Validate(context, definition) : SilaReportStudioService.Demand(context)
         ' Nothing means every identifier was resolved in place in definition.
         If pendingChoices.Count = 0 Then Return Nothing
         Return New JObject From {{"clarification", "حدد الاسم المطلوب لإكمال التقرير. إن لم يظهر، اكتب اسمه كاملًا أو رقم الحساب."}, {"draft_definition", definition.DeepClone()}, {"entity_choices", pendingChoices}}
@@ -138,7 +138,7 @@ Friend NotInheritable Class VelratoReportStudioEntityResolution
     ''' </summary>
     Private Shared Function AllowsZero(context As VelratoReportStudioContext, key As String) As Boolean
         If KindFor(key) = "cost" Then
-            Try : VelratoReportStudioDimensionValidation.ResolveCost(context, 0L)
+            Try : SilaReportStudioDimensionValidation.ResolveCost(context, 0L)
             Catch ex As UnauthorizedAccessException : Return False
             End Try
         End If
@@ -185,7 +185,7 @@ Friend NotInheritable Class VelratoReportStudioEntityResolution
         Return rows
     End Function
     Friend Shared Function ResolveChoice(context As VelratoReportStudioContext, paramKey As String, id As Long, selectedPeriod As Long?) As JObject
-        VelratoReportStudioService.Demand(context)
+        SilaReportStudioService.Demand(context)
         Dim kind = KindFor(paramKey)
         If kind = "" OrElse id < 0L OrElse (selectedPeriod.HasValue AndAlso selectedPeriod.Value < 0L) Then Throw New ArgumentException("اختيار المصدر غير صالح.")
         If id = 0L Then
@@ -201,17 +201,17 @@ Friend NotInheritable Class VelratoReportStudioEntityResolution
     End Function
 
     Friend Shared Function Lookup(context As VelratoReportStudioContext, kind As String, term As String, knownId As Long?, Optional selectedPeriod As Long? = Nothing) As JArray
-        VelratoReportStudioService.Demand(context)
-        Using VelratoReportStudioService.EnterActor(context)
-            If kind = "branch" AndAlso Not VelratoBranchSession.FeatureEnabledStrict() Then Return New JArray
-            If kind = "project" AndAlso Not VelratoReportDimensions.ProjectsVisible() Then Return New JArray
+        SilaReportStudioService.Demand(context)
+        Using SilaReportStudioService.EnterActor(context)
+            If kind = "branch" AndAlso Not SilaBranchSession.FeatureEnabledStrict() Then Return New JArray
+            If kind = "project" AndAlso Not SilaReportDimensions.ProjectsVisible() Then Return New JArray
             Dim lockedCost As Long? = Nothing
             If kind = "cost" Then
-                lockedCost = VelratoReportStudioDimensionValidation.ResolveCost(context, Nothing)
+                lockedCost = SilaReportStudioDimensionValidation.ResolveCost(context, Nothing)
                 ' A user who may not change the cost centre sees only the locked one. With no
                 ' locked cost centre, nothing is listed.
                 If Not context.ReportAllowed("ChangeTreeCost") AndAlso Not lockedCost.HasValue Then Return New JArray
-                If Not lockedCost.HasValue AndAlso Not VelratoReportDimensions.CostCentersVisible() Then Return New JArray
+                If Not lockedCost.HasValue AndAlso Not SilaReportDimensions.CostCentersVisible() Then Return New JArray
             End If
             Dim source As String, extraFilter = ""
             If kind = "branch" Then
@@ -242,7 +242,7 @@ Friend NotInheritable Class VelratoReportStudioEntityResolution
                     Case "branch" : source = "SELECT BranchID Id,BranchName Name,BranchNo Number,N'' ParentName FROM dbo.TblBranch WHERE ISNULL(Del,0)<>1"
                     Case "cost" : source = "SELECT TreeCostID Id,TreeCostName Name,TreeCostNo Number,N'' ParentName FROM dbo.TblTreeCost WHERE ISNULL(Del,0)<>1" & If(UserFlag(context, "ShowHideTreeCost"), "", " AND ISNULL(HideTreeCost,0)=0")
                     Case "project" : source = "SELECT ProjectID Id,ProjectName Name,ProjectNo Number,N'' ParentName FROM dbo.TblProject WHERE ISNULL(Del,0)<>1"
-                    Case "item" : source = "SELECT a.ItemID Id,a.ItemName Name,ISNULL(a.ItemCode,N'') Number,N'' ParentName FROM dbo.TblItem a WHERE ISNULL(a.Del,0)<>1" & VelratoItemMasterQueryHelper.StandardItemFilter(context.Source, "a")
+                    Case "item" : source = "SELECT a.ItemID Id,a.ItemName Name,ISNULL(a.ItemCode,N'') Number,N'' ParentName FROM dbo.TblItem a WHERE ISNULL(a.Del,0)<>1" & SilaItemMasterQueryHelper.StandardItemFilter(context.Source, "a")
                     Case "store" : source = "SELECT StoreID Id,StoreName Name,N'' Number,N'' ParentName FROM dbo.TblStore"
                     Case Else : Return New JArray
                 End Select
@@ -317,7 +317,7 @@ Friend NotInheritable Class VelratoReportStudioEntityResolution
             End Using
             ' Permissions are checked again after the read, so a change during the query is not
             ' returned as a result.
-            VelratoReportStudioService.Demand(context)
+            SilaReportStudioService.Demand(context)
             Return result
         End Using
     End Function

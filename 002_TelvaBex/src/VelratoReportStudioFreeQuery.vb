@@ -20,7 +20,7 @@ Friend NotInheritable Class VelratoReportStudioFreeQuery
         ' administrator or credential check.
         If context Is Nothing OrElse Not context.CaptureValid OrElse context.IsWeb Then Return False
         If context.Actor = 0 Then Return True
-        Return VelratoReportStudioRepository.IsAdministrator(context) AndAlso VelratoAiAdminCredential.IsConfigured()
+        Return SilaReportStudioRepository.IsAdministrator(context) AndAlso SilaAiAdminCredential.IsConfigured()
     End Function
 
     Friend Shared Function Run(ctx As VelratoReportStudioContext, definition As VelratoReportDefinition, token As Threading.CancellationToken) As VelratoReportRunResult
@@ -29,7 +29,7 @@ Friend NotInheritable Class VelratoReportStudioFreeQuery
         Try
             ' Only UnauthorizedAccessException becomes DENIED; any other exception from Demand
             ' propagates.
-            VelratoReportStudioService.Demand(ctx)
+            SilaReportStudioService.Demand(ctx)
         Catch ex As UnauthorizedAccessException
             Return Failed("DENIED", ex.Message)
         End Try
@@ -39,7 +39,7 @@ Friend NotInheritable Class VelratoReportStudioFreeQuery
         Dim referenced As List(Of String) = Nothing
         Dim safeSql As String
         Try
-            safeSql = VelratoAgentReadonlySqlTool.Validate(definition.FreeQuerySql, True, False, VelratoAgentKnowledge.KnownObjectNames(), referenced, MaxRows)
+            safeSql = SilaAgentReadonlySqlTool.Validate(definition.FreeQuerySql, True, False, SilaAgentKnowledge.KnownObjectNames(), referenced, MaxRows)
         Catch ex As OperationCanceledException
             Throw
         Catch ex As Exception
@@ -55,7 +55,7 @@ Friend NotInheritable Class VelratoReportStudioFreeQuery
         token.ThrowIfCancellationRequested()
         Dim table As DataTable
         Try
-            table = VelratoAgentReadonlySqlTool.ExecuteSafe(ctx.Source, safeSql, True, TimeoutSeconds)
+            table = SilaAgentReadonlySqlTool.ExecuteSafe(ctx.Source, safeSql, True, TimeoutSeconds)
         Catch ex As OperationCanceledException
             Throw
         Catch ex As Exception
@@ -67,7 +67,7 @@ Friend NotInheritable Class VelratoReportStudioFreeQuery
             ' Reaching the cap counts as truncated. A query that returns exactly 5000 rows is
             ' flagged even if nothing was cut.
             Dim truncated As Boolean = table.Rows.Count >= MaxRows
-            Dim materialized = VelratoReportStudio.Materialize(definition, ResultMetadata(table), table, Not truncated)
+            Dim materialized = SilaReportStudio.Materialize(definition, ResultMetadata(table), table, Not truncated)
             ApplyLabel(materialized, definition, referenced)
             Log(ctx, definition.FreeQueryPurpose, safeSql, True, table.Rows.Count, "")
             Return New VelratoReportRunResult With {.Ok = True, .PreviewJson = materialized.Json, .OutputTable = materialized.OutputTable, .RawTable = table}
@@ -122,7 +122,7 @@ Friend NotInheritable Class VelratoReportStudioFreeQuery
     Private Shared Sub Log(ctx As VelratoReportStudioContext, purpose As String, sql As String, succeeded As Boolean, rows As Integer, errorText As String)
         ' Log fields are capped: purpose at 200, SQL at 4000 and error at 300 characters. user_no
         ' is -1 when there is no context.
-        VelratoAiRuntimeLogger.WriteRuntimeEvent("STUDIO_FREE_QUERY", "", New Dictionary(Of String, Object) From {
+        SilaAiRuntimeLogger.WriteRuntimeEvent("STUDIO_FREE_QUERY", "", New Dictionary(Of String, Object) From {
             {"user_no", If(ctx Is Nothing, -1L, ctx.Actor)},
             {"purpose", Truncate(If(purpose, ""), MaxPurposeLength)},
             {"sql", Truncate(If(sql, ""), 4000)},

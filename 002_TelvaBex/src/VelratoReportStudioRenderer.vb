@@ -38,9 +38,9 @@ Friend NotInheritable Class VelratoReportStudioRenderer
     End Function
 
     Friend Shared Function Render(context As VelratoReportStudioContext, definition As JObject, run As VelratoReportRunResult) As VelratoReportStudioRendered
-        VelratoReportStudioService.Demand(context)
+        SilaReportStudioService.Demand(context)
         If run Is Nothing OrElse Not run.Ok Then Throw New InvalidOperationException("لا توجد نتيجة صالحة للتصدير.")
-        Dim validated = VelratoReportStudioService.Validate(context, definition)
+        Dim validated = SilaReportStudioService.Validate(context, definition)
         Dim output As New VelratoReportStudioRendered With {
             .RunID = Guid.NewGuid(),
             .DefinitionHash = CanonicalHash(definition),
@@ -62,8 +62,8 @@ Friend NotInheritable Class VelratoReportStudioRenderer
         End Using
         ' Demand runs again after both exports are built. If it throws, Capture is skipped and
         ' nothing is delivered.
-        VelratoReportStudioService.Demand(context)
-        VelratoReportStudioDelivery.Capture(context, output)
+        SilaReportStudioService.Demand(context)
+        SilaReportStudioDelivery.Capture(context, output)
         ' These two keys are set after Capture, so output.Json has neither of them while Capture
         ' runs.
         output.Json("run_id") = output.RunID.ToString("D")

@@ -24,8 +24,8 @@ Friend NotInheritable Class VelratoReportStudioTemplates
     Friend Shared Function Catalog(context As VelratoReportStudioContext) As JArray
         Dim templates As New JArray()
         ' Non-administrators get an empty list instead of the exception that Resolve throws.
-        If Not VelratoReportStudioRepository.IsAdministrator(context) Then Return templates
-        VelratoReportStudioService.Demand(context)
+        If Not SilaReportStudioRepository.IsAdministrator(context) Then Return templates
+        SilaReportStudioService.Demand(context)
         Using sql = New SqlClient.SqlConnection(context.Source)
             sql.Open()
             Dim sheets = VelratoStoreRepository.Table(sql, Nothing,
@@ -58,8 +58,8 @@ Friend NotInheritable Class VelratoReportStudioTemplates
 
     Friend Shared Function Resolve _
             (context As VelratoReportStudioContext, reportName As String, sheet As Long) As Target
-        VelratoReportStudioService.Demand(context)
-        If Not VelratoReportStudioRepository.IsAdministrator(context) Then
+        SilaReportStudioService.Demand(context)
+        If Not SilaReportStudioRepository.IsAdministrator(context) Then
             Throw New UnauthorizedAccessException("إدارة القوالب تحتاج صلاحية إدارة الصلاحيات.")
         End If
         Using sql = New SqlClient.SqlConnection(context.Source)
@@ -93,10 +93,10 @@ Friend NotInheritable Class VelratoReportStudioTemplates
         If New Long() {8, 9, 19, 20}.Contains(document) Then
             family = "receipt"
             report = "RptEsal"
-            permissionKey=VelratoPermissionCatalog.ReceiptPermissionKey(document,"Print")
+            permissionKey=SilaPermissionCatalog.ReceiptPermissionKey(document,"Print")
         ElseIf New Long() {1, 2, 3, 4, 5, 6, 10, 13, 14, 15, 16, 17, 18}.Contains(document) Then
             family = "invoice"
-            permissionKey=VelratoPermissionCatalog.DocumentPermissionKey(document,"Print")
+            permissionKey=SilaPermissionCatalog.DocumentPermissionKey(document,"Print")
             ' ProgramSnapshot must hold at least one row, because Rows(0) throws on an empty
             ' table.
             Dim settings = context.ProgramSnapshot.Rows(0)
@@ -117,7 +117,7 @@ Friend NotInheritable Class VelratoReportStudioTemplates
         ' this book.
         If String.IsNullOrWhiteSpace(permissionKey) OrElse
            Not VelratoPermissionEvaluator.EvaluateFor(context.Subject, permissionKey, False).ExecuteAllowed Then Return Nothing
-        Dim definition = VelratoPermissionCatalog.Find(permissionKey)
+        Dim definition = SilaPermissionCatalog.Find(permissionKey)
         If definition Is Nothing Then Return Nothing
         Dim printScope = VelratoPermissionEvaluator.ResourceScopePredicateFor(context.Subject,definition.ResourceKey, "Print")
         If printScope.Failed OrElse printScope.BoundUserNo <> context.Actor Then 
@@ -146,7 +146,7 @@ Friend NotInheritable Class VelratoReportStudioTemplates
             {"sheet_id", target.Sheet}
         }
         If historical.HasValue Then request("revision") = historical.Value
-        Dim response = VelratoReportStudioRepository.Execute(context, "template_get", request, Guid.Empty)
+        Dim response = SilaReportStudioRepository.Execute(context, "template_get", request, Guid.Empty)
         Dim template = CType(response("template"), JObject)
         Dim encoded = CStr(template("layout_xml"))
         Dim bytes As Byte()
@@ -159,9 +159,9 @@ Friend NotInheritable Class VelratoReportStudioTemplates
             bytes = Convert.FromBase64String(encoded)
         End If
         ' The bytes are validated before they are re-encoded and projected.
-        VelratoReportStudioTemplateXml.Read(bytes)
+        SilaReportStudioTemplateXml.Read(bytes)
         template("layout_xml") = Convert.ToBase64String(bytes)
-        template("layout") = VelratoReportStudioTemplateXml.Projection(bytes)
+        template("layout") = SilaReportStudioTemplateXml.Projection(bytes)
         Return response
     End Function
 
@@ -176,7 +176,7 @@ Friend NotInheritable Class VelratoReportStudioTemplates
             Throw New DBConcurrencyException("تغير القالب؛ افتح الإصدار الحالي أولًا.")
         End If
         Dim layout = TryCast(payload("layout"), JObject)
-        Dim patched = VelratoReportStudioTemplateXml.Patch(Convert.FromBase64String(CStr(template("layout_xml"))), layout)
+        Dim patched = SilaReportStudioTemplateXml.Patch(Convert.FromBase64String(CStr(template("layout_xml"))), layout)
         Return SaveBytes(context, target, patched, template.Value(Of Long)("revision"), CStr(template("layout_hash")), request)
     End Function
 
@@ -186,14 +186,14 @@ Friend NotInheritable Class VelratoReportStudioTemplates
         ' Resolve runs again because SaveBytes is reachable without going through Save or Restore,
         ' and the permission checks must hold on every write.
         Resolve(context, target.ReportName, target.Sheet)
-        VelratoReportStudioTemplateXml.Read(bytes)
+        SilaReportStudioTemplateXml.Read(bytes)
         Dim envelope = New JObject From {
             {"report_name", target.ReportName},
             {"sheet_id", target.Sheet},
             {"revision", expectedRevision},
             {"expected_layout_hash", expectedHash},
             {"layout_xml", Convert.ToBase64String(bytes)},
-            {"layout", VelratoReportStudioTemplateXml.Projection(bytes)}
+            {"layout", SilaReportStudioTemplateXml.Projection(bytes)}
         }
         ' Revision 0 with no hash means nothing has been stored yet, so the designer's default
         ' layout goes along as the baseline.
@@ -202,7 +202,7 @@ Friend NotInheritable Class VelratoReportStudioTemplates
                 envelope("original_layout_xml") = Convert.ToBase64String(SerializeClean(report))
             End Using
         End If
-        VelratoReportStudioRepository.Execute(context, "template_save", envelope, request)
+        SilaReportStudioRepository.Execute(context, "template_save", envelope, request)
         ' The cache is cleared so the designer does not go on showing the layout from before the
         ' save.
         FrmReportsDesigner.ClearLayoutCache()
@@ -283,7 +283,7 @@ Friend NotInheritable Class VelratoReportStudioTemplates
         ' The action is always template_save, because Save and Restore both end in that operation.
         Dim query = New JObject From
             {{"action", "template_save"}, {"report_name", target.ReportName}, {"sheet_id", target.Sheet}}
-        Return VelratoReportStudioRepository.Execute(context, "mutation_get", query, request).Value(Of Boolean)("found")
+        Return SilaReportStudioRepository.Execute(context, "mutation_get", query, request).Value(Of Boolean)("found")
     End Function
 
     Friend Shared Function Factory(reportName As String) As DevExpress.XtraReports.UI.XtraReport
@@ -330,7 +330,7 @@ Friend NotInheritable Class VelratoReportStudioTemplates
     End Function
 
     Friend Shared Sub ApplyForPreview(report As DevExpress.XtraReports.UI.XtraReport, xml() As Byte)
-        VelratoReportStudioTemplateXml.Read(xml)
+        SilaReportStudioTemplateXml.Read(xml)
         Dim dataSource = report.DataSource
         Dim parameters As New Dictionary(Of String, Object)(StringComparer.Ordinal)
         ' Applying a layout resets visibility, data source and parameter values, so these are

@@ -4,23 +4,23 @@ Partial Public NotInheritable Class VelratoReportWizardService
             Case "all"
                 Return New VelratoPlanDateRange()
             Case "thisweek"
-                Return VelratoDateRangeResolver.Resolve("", New VelratoPlanDateRange() With {
+                Return SilaDateRangeResolver.Resolve("", New VelratoPlanDateRange() With {
                     .Kind = "this_week"
                 }, Nothing)
             Case "thismonth"
-                Return VelratoDateRangeResolver.Resolve("", New VelratoPlanDateRange() With {
+                Return SilaDateRangeResolver.Resolve("", New VelratoPlanDateRange() With {
                     .Kind = "this_month"
                 }, Nothing)
             Case "lastmonth"
-                Return VelratoDateRangeResolver.Resolve("", New VelratoPlanDateRange() With {
+                Return SilaDateRangeResolver.Resolve("", New VelratoPlanDateRange() With {
                     .Kind = "last_month"
                 }, Nothing)
             Case "thisyear"
-                Return VelratoDateRangeResolver.Resolve("", New VelratoPlanDateRange() With {
+                Return SilaDateRangeResolver.Resolve("", New VelratoPlanDateRange() With {
                     .Kind = "this_year"
                 }, Nothing)
             Case Else
-                Return VelratoDateRangeResolver.Resolve("", New VelratoPlanDateRange() With {
+                Return SilaDateRangeResolver.Resolve("", New VelratoPlanDateRange() With {
                     .Kind = If(periodKey, "").Trim().ToLowerInvariant()
                 }, Nothing)
         End Select
@@ -28,12 +28,12 @@ Partial Public NotInheritable Class VelratoReportWizardService
 
     Private Shared Function BuildSyntheticUserText(draft As SilaReportWizardDraft, optionItem As SilaReportWizardOption) As String
         If optionItem Is Nothing Then
-            Return VelratoResultFormatter.NormalizeOutgoingText(If(draft Is Nothing, "", draft.OriginalText), Nothing)
+            Return SilaResultFormatter.NormalizeOutgoingText(If(draft Is Nothing, "", draft.OriginalText), Nothing)
         End If
 
         Dim optionText As String = GetWizardOptionDisplayLabel(optionItem.OptionKey, optionItem.Label)
         If String.IsNullOrWhiteSpace(optionText) Then
-            Return VelratoResultFormatter.NormalizeOutgoingText(If(draft Is Nothing, "", draft.OriginalText), Nothing)
+            Return SilaResultFormatter.NormalizeOutgoingText(If(draft Is Nothing, "", draft.OriginalText), Nothing)
         End If
 
         Dim parts As New List(Of String) From {optionText}
@@ -61,7 +61,7 @@ Partial Public NotInheritable Class VelratoReportWizardService
         Dim workOrderValue As String = GetSlotValue(draft, "work_order")
         If workOrderValue <> "" Then parts.Add(U("") & " " & workOrderValue)
 
-        Return VelratoResultFormatter.NormalizeOutgoingText(String.Join(" ", parts), Nothing)
+        Return SilaResultFormatter.NormalizeOutgoingText(String.Join(" ", parts), Nothing)
     End Function
 
     Private Shared Function BuildNoDataMessage(draft As SilaReportWizardDraft) As String
@@ -89,7 +89,7 @@ Partial Public NotInheritable Class VelratoReportWizardService
     End Function
 
     Private Shared Function BuildCancelCurrentWizardPrompt(pending As SilaPendingPlanSession, logContext As SilaAiLogContext) As SilaProcessResult
-        VelratoAiSessionStore.TryConsumePendingPlan(pending.SessionId, pending.ChatId, Nothing, Nothing)
+        SilaAiSessionStore.TryConsumePendingPlan(pending.SessionId, pending.ChatId, Nothing, Nothing)
         Return SilaProcessResult.CreateNeedUserPick(U(""), Nothing, Nothing)
     End Function
 
@@ -121,16 +121,16 @@ Partial Public NotInheritable Class VelratoReportWizardService
     End Function
 
     Private Shared Function IsSkipText(text As String) As Boolean
-        Dim normalizedText As String = VelratoIntentFrameService.NormalizeIntentText(VelratoResultFormatter.NormalizeIncomingText(text, Nothing))
-        Return normalizedText = VelratoIntentFrameService.NormalizeIntentText(U("")) OrElse
-               normalizedText = VelratoIntentFrameService.NormalizeIntentText(U("")) OrElse
+        Dim normalizedText As String = SilaIntentFrameService.NormalizeIntentText(SilaResultFormatter.NormalizeIncomingText(text, Nothing))
+        Return normalizedText = SilaIntentFrameService.NormalizeIntentText(U("")) OrElse
+               normalizedText = SilaIntentFrameService.NormalizeIntentText(U("")) OrElse
                normalizedText = "skip"
     End Function
 
     Private Shared Function IsAllText(text As String) As Boolean
-        Dim normalizedText As String = VelratoIntentFrameService.NormalizeIntentText(VelratoResultFormatter.NormalizeIncomingText(text, Nothing))
-        Return normalizedText = VelratoIntentFrameService.NormalizeIntentText(U("")) OrElse
-               normalizedText = VelratoIntentFrameService.NormalizeIntentText(U("")) OrElse
+        Dim normalizedText As String = SilaIntentFrameService.NormalizeIntentText(SilaResultFormatter.NormalizeIncomingText(text, Nothing))
+        Return normalizedText = SilaIntentFrameService.NormalizeIntentText(U("")) OrElse
+               normalizedText = SilaIntentFrameService.NormalizeIntentText(U("")) OrElse
                normalizedText = "all"
     End Function
 End Class

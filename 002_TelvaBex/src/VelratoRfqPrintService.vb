@@ -56,8 +56,8 @@ Public NotInheritable Class VelratoRfqPrintService
                                       transaction As SqlTransaction,
                                       sheetId As Long,
                                       fatoraId As Long) As RequestHeader
-        VelratoOrderWorkflowSql.RequireOpen(connection, transaction)
-        Dim t = VelratoOrderWorkflowSql.Query(connection, transaction,
+        SilaOrderWorkflowSql.RequireOpen(connection, transaction)
+        Dim t = SilaOrderWorkflowSql.Query(connection, transaction,
            "SELECT TOP(1) ISNULL(CONVERT(nvarchar(50),f.DocumentNo),N'') AS DocumentNo," &
            "f.DocumentDate,ISNULL(s.SheetName,N'') AS SheetName," &
            "CONVERT(bigint,ISNULL(f.BranchID,0)) AS BranchID " &
@@ -76,7 +76,7 @@ Public NotInheritable Class VelratoRfqPrintService
         ' Only the day is kept, so the printed date has no time part.
         If Not IsDBNull(r("DocumentDate")) Then header.DocumentDate = Convert.ToDateTime(r("DocumentDate"), CultureInfo.InvariantCulture).Date
         header.BookName = Text(r, "SheetName")
-        header.BranchID = VelratoOrderWorkflowSql.ToLong(r("BranchID"))
+        header.BranchID = SilaOrderWorkflowSql.ToLong(r("BranchID"))
         Return header
     End Function
 

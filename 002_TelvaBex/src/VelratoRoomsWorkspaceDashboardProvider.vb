@@ -84,8 +84,8 @@ Public NotInheritable Class VelratoRoomsWorkspaceDashboardProvider
                       "SELECT TOP(100) ItemNo AS [رقم الغرفة],ItemName AS [اسم الغرفة],ISNULL(RoomFloor,N'') AS [الطابق]," &
                       statusExpression & " AS [الحالة],CASE WHEN IsOverdue=1 THEN N'متجاوزة' ELSE N'' END AS [تجاوز الخروج] " &
                       "FROM RoomState WHERE 1=1" & drilldownFilter & filter & " ORDER BY ItemID"
-        Dim metricsTask = VelratoWorkspaceSectionDataLoader.LoadAsync("Rooms.Metrics", metricsSql, QueryParameters(context), "تعذر تحميل مؤشرات الغرف.", cancellationToken)
-        Dim chartTask = VelratoWorkspaceSectionDataLoader.LoadAsync("Rooms.Chart", chartSql, QueryParameters(context), "تعذر تحميل تحليل حالة الغرف.", cancellationToken)
+        Dim metricsTask = SilaWorkspaceSectionDataLoader.LoadAsync("Rooms.Metrics", metricsSql, QueryParameters(context), "تعذر تحميل مؤشرات الغرف.", cancellationToken)
+        Dim chartTask = SilaWorkspaceSectionDataLoader.LoadAsync("Rooms.Chart", chartSql, QueryParameters(context), "تعذر تحميل تحليل حالة الغرف.", cancellationToken)
         ' Both queries run at the same time. Each result carries its own ErrorMessage, and the two
         ' are passed to the snapshot separately.
         Dim results = Await Task.WhenAll(metricsTask, chartTask)

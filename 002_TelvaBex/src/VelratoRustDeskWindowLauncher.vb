@@ -7,7 +7,7 @@ Public NotInheritable Class VelratoRustDeskWindowLauncher
     Private ReadOnly _start As Action(Of ProcessStartInfo)
 
     Public Sub New(applicationDirectory As String)
-        Me.New(New VelratoRustDeskExecutableResolver(applicationDirectory), AddressOf StartWindow)
+        Me.New(New SilaRustDeskExecutableResolver(applicationDirectory), AddressOf StartWindow)
     End Sub
 
     ''' <summary>
@@ -27,7 +27,7 @@ Public NotInheritable Class VelratoRustDeskWindowLauncher
     ''' </summary>
     Public Function TryOpen() As Boolean
         Try
-            Dim resolution As VelratoRustDeskExecutableResult = Me._resolver.Resolve()
+            Dim resolution As SilaRustDeskExecutableResult = Me._resolver.Resolve()
             If resolution Is Nothing OrElse Not resolution.IsAvailable Then Return False
             ' No arguments are passed, and the working directory is the executable's own folder.
             Me._start(New System.Diagnostics.ProcessStartInfo(resolution.ExecutablePath) With {.Arguments = System.String.Empty, .WorkingDirectory = System.IO.Path.GetDirectoryName(resolution.ExecutablePath), .UseShellExecute = False, .CreateNoWindow = False, .WindowStyle = System.Diagnostics.ProcessWindowStyle.Normal})

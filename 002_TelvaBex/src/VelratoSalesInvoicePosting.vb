@@ -26,7 +26,7 @@ Public NotInheritable Class VelratoSalesInvoicePosting
         VelratoInvoiceDocumentPostingService.AssertInvoiceMutationAllowed(connection, transaction, invoice, sheet, True)
         ' This is an ordinal match against the stamp read when the invoice was shown. Any change
         ' since then stops the post before anything is written.
-        If Not String.Equals(ExpectedStamp, VelratoInvoiceLineOrderService.ReadOpeningStampWithLockHeld(connection, transaction, invoice, sheet), StringComparison.Ordinal) Then Throw New DBConcurrencyException("تغيرت الفاتورة منذ عرضها. أعد قراءتها قبل الترحيل.")
+        If Not String.Equals(ExpectedStamp, SilaInvoiceLineOrderService.ReadOpeningStampWithLockHeld(connection, transaction, invoice, sheet), StringComparison.Ordinal) Then Throw New DBConcurrencyException("تغيرت الفاتورة منذ عرضها. أعد قراءتها قبل الترحيل.")
         Using scope As New DataSet()
             Using command As New SqlClient.SqlCommand("SELECT * FROM dbo.TblFatora WHERE FatoraID=@invoice AND DocumentType=@sheet; SELECT * FROM dbo.TblSheet WHERE SheetID=@sheet; SELECT * FROM dbo.TblFatoraHaraka WHERE FatoraID=@invoice AND DocumentType=@sheet", connection, transaction)
                 Using adapter As New SqlClient.SqlDataAdapter(command)
@@ -135,7 +135,7 @@ Public NotInheritable Class VelratoSalesInvoicePosting
             End Using
         End Using
         ' Read after every write in this transaction, so it is the stamp of the posted invoice.
-        CommittedStamp = VelratoInvoiceLineOrderService.ReadOpeningStampWithLockHeld(connection, transaction, invoice, sheet)
+        CommittedStamp = SilaInvoiceLineOrderService.ReadOpeningStampWithLockHeld(connection, transaction, invoice, sheet)
     End Sub
     Private Shared Function Number(ByVal row As DataRow, ByVal field As String) As Decimal
         ' A null field reads as 0.

@@ -1056,7 +1056,7 @@ END", conn, tx)
                 End Using
             End Using
         Catch ex As Exception
-            Throw New InvalidOperationException(VelratoDatabaseSchemaUpdateService.FormatSchemaErrorForUser(ex.Message), ex)
+            Throw New InvalidOperationException(SilaDatabaseSchemaUpdateService.FormatSchemaErrorForUser(ex.Message), ex)
         End Try
     End Sub
 
@@ -1250,12 +1250,12 @@ END", conn, tx)
         If context Is Nothing OrElse context.OwnerForm Is Nothing OrElse context.OwnerForm.IsDisposed Then Return False
 
         Dim session = VelratoSessionContext.Current
-        Dim token As CancellationToken = If(OBJ Is Nothing, CancellationToken.None, VelratoCompanyLinkState.TokenFor(OBJ.SQLconn))
+        Dim token As CancellationToken = If(OBJ Is Nothing, CancellationToken.None, SilaCompanyLinkState.TokenFor(OBJ.SQLconn))
         ' With a token that cannot be canceled, the restore runs synchronously on the calling
         ' thread.
         If Not token.CanBeCanceled Then Return RestoreDefaultLayout(context)
 
-        VelratoCompanyLinkState.GuardOperation(token)
+        SilaCompanyLinkState.GuardOperation(token)
         Dim contextKey = CreateContextKey(context)
         ' Same session and a memo for the current document type means no background work is
         ' needed.
@@ -1288,13 +1288,13 @@ END", conn, tx)
         Try
             Dim loaded As CachedDefaultLayout = Await Task.Run(Of CachedDefaultLayout)(
                 Function()
-                    VelratoCompanyLinkState.GuardOperation(token)
+                    SilaCompanyLinkState.GuardOperation(token)
                     Dim loadedName As String = Nothing
                     Dim loadedData = LoadDefaultLayoutBytes(snapshot, loadedName, source)
                     Return New CachedDefaultLayout() With {.LayoutName = loadedName, .LayoutData = loadedData}
                 End Function)
 
-            VelratoCompanyLinkState.GuardOperation(token)
+            SilaCompanyLinkState.GuardOperation(token)
             ' The result is discarded if the caches were forgotten, or if another restore replaced
             ' or cleared the marker. It is also discarded if the form is closing, the session
             ' changed, or the key (and with it the document type) changed during the load.

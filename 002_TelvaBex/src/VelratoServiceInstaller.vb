@@ -495,7 +495,7 @@ Public NotInheritable Class VelratoServiceInstaller
         ' exists yet, the failure is ignored.
         Try
             ' When the read fails, DefaultCompany keeps whatever value it already had.
-            config.DefaultCompany = VelratoResidentDeviceSettings.ReadDefault(config.ServerName, config.RegistryDatabase)
+            config.DefaultCompany = SilaResidentDeviceSettings.ReadDefault(config.ServerName, config.RegistryDatabase)
         Catch
         End Try
         ' Options given on the command line win over the values above.

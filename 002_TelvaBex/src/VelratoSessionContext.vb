@@ -72,7 +72,7 @@ Public NotInheritable Class VelratoSessionContext
             .ProductName = CStr(If(TelvaBexModule.SystemTypeName, String.Empty)),
             .UserNumber = CurrentUserNumber(),
             .GroupNumber = CurrentGroupNumber(),
-            .BranchNumber = VelratoExecutionUserContext.Current.CurrentBranchID
+            .BranchNumber = SilaExecutionUserContext.Current.CurrentBranchID
         }
         ' If the connection string cannot be parsed, server and database fall back to the
         ' module values. If OBJ or SQLconn is Nothing, both stay empty.

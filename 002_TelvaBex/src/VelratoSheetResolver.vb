@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 Imports System.Text.RegularExpressions
-Imports TelvaBex.VelratoBusinessRules
+Imports TelvaBex.SilaBusinessRules
 
 ''' <summary>
 ''' Resolves a requested invoice kind or receipt book type to one printable sheet from TblSheet, or
@@ -76,7 +76,7 @@ Public NotInheritable Class VelratoSheetResolver
         ' Ids of zero or below are rejected without querying.
         If sheetId <= 0 Then Return Nothing
 
-        Dim dt = VelratoSqlExecutor.ExecuteLookup(
+        Dim dt = SilaSqlExecutor.ExecuteLookup(
             "SELECT TOP 1
   s.SheetID,
   s.SheetName,
@@ -92,7 +92,7 @@ WHERE ISNULL(s.Del, 0) <> 1
         If dt.Rows.Count <> 1 Then Return Nothing
         ' The permission check runs after the lookup. A sheet the user may not use returns
         ' Nothing, the same as a missing one.
-        If Not VelratoPermissionService.CanUseSheetForCurrentContext(sheetId, logContext) Then Return Nothing
+        If Not SilaPermissionService.CanUseSheetForCurrentContext(sheetId, logContext) Then Return Nothing
         Return BuildEntity(dt.Rows(0), "picked")
     End Function
 
@@ -129,7 +129,7 @@ WHERE ISNULL(s.Del, 0) <> 1
     End Function
 
     Private Shared Function SearchSelectableInvoiceSheets(logContext As SilaAiLogContext) As DataTable
-        Return VelratoPermissionService.FilterSheetRows(VelratoSqlExecutor.ExecuteLookup(
+        Return SilaPermissionService.FilterSheetRows(SilaSqlExecutor.ExecuteLookup(
             "SELECT TOP 50
   s.SheetID,
   s.SheetName,
@@ -164,7 +164,7 @@ ORDER BY s.SheetName, s.SheetID",
 
         ' The IN list is joined as text from the integers kept above; no parameter is used for it.
         Dim inList = String.Join(",", cleaned.ToArray())
-        Return VelratoPermissionService.FilterSheetRows(VelratoSqlExecutor.ExecuteLookup(
+        Return SilaPermissionService.FilterSheetRows(SilaSqlExecutor.ExecuteLookup(
             "SELECT TOP 50
   s.SheetID,
   s.SheetName,
@@ -184,7 +184,7 @@ ORDER BY " & VelratoDocumentTypeNames.DisplayOrderSql("s.DocumentType") & ", s.S
     ''' beyond that is never seen.
     ''' </summary>
     Private Shared Function SearchSheetsByCanonicalTable(tblNoName As String, logContext As SilaAiLogContext) As DataTable
-        Return VelratoPermissionService.FilterSheetRows(VelratoSqlExecutor.ExecuteLookup(
+        Return SilaPermissionService.FilterSheetRows(SilaSqlExecutor.ExecuteLookup(
             "SELECT TOP 20
   s.SheetID,
   s.SheetName,
@@ -204,7 +204,7 @@ ORDER BY s.SheetName, s.SheetID",
     End Function
 
     Private Shared Function SearchApproximateReceiptSheets(bookType As String, userText As String, logContext As SilaAiLogContext) As List(Of VelratoSuggestionOption)
-        Dim rows = VelratoSqlExecutor.ExecuteLookup(
+        Dim rows = SilaSqlExecutor.ExecuteLookup(
             "SELECT TOP 50
   s.SheetID,
   s.SheetName,
@@ -217,7 +217,7 @@ ORDER BY s.SheetName, s.SheetID",
             New SqlParameter() {},
             logContext
         )
-        rows = VelratoPermissionService.FilterSheetRows(rows, logContext)
+        rows = SilaPermissionService.FilterSheetRows(rows, logContext)
 
         Dim scored As New List(Of VelratoSuggestionOption)()
         Dim sourceText = If(userText, "")
@@ -262,7 +262,7 @@ ORDER BY s.SheetName, s.SheetID",
         If documentTypes.Count > 0 Then
             rows = SearchInvoiceSheetsByDocumentTypes(documentTypes, logContext)
         Else
-            rows = VelratoSqlExecutor.ExecuteLookup(
+            rows = SilaSqlExecutor.ExecuteLookup(
                 "SELECT TOP 50
   s.SheetID,
   s.SheetName,
@@ -275,7 +275,7 @@ ORDER BY s.SheetName, s.SheetID",
                 New SqlParameter() {},
                 logContext
             )
-            rows = VelratoPermissionService.FilterSheetRows(rows, logContext)
+            rows = SilaPermissionService.FilterSheetRows(rows, logContext)
         End If
 
         Dim scored As New List(Of VelratoSuggestionOption)()

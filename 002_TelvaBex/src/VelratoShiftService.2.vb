@@ -95,7 +95,7 @@ SELECT @NeedsUpdate AS NeedsUpdate
     ''' caller gets False.
     ''' </summary>
     Private Function ExecuteShiftSchemaCommand(sql As String) As Boolean
-        Dim errorMessage As String = VelratoDatabaseSchemaUpdateService.ExecuteSchemaSql(sql, "")
+        Dim errorMessage As String = SilaDatabaseSchemaUpdateService.ExecuteSchemaSql(sql, "")
         If errorMessage.Trim() <> "" Then
             XtraMessageBox.Show(errorMessage, "تحديث جداول الورديات", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return False
@@ -137,7 +137,7 @@ SELECT @NeedsUpdate AS NeedsUpdate
             Next
             ' Only the first row of the user and group join is used.
             UserDr = UserDt.Rows(0)
-            VelratoLegacyPermissionProjection.Apply(UserDr, CLng(OBJ.ToDec(User)))
+            SilaLegacyPermissionProjection.Apply(UserDr, CLng(OBJ.ToDec(User)))
         Catch
         End Try
     End Sub

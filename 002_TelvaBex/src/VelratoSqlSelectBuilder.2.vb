@@ -104,7 +104,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
     End Sub
 
     Private Shared Function HasRuntimeColumn(tableName As String, columnName As String) As Boolean
-        Return VelratoRuntimeSchemaInspector.HasDatabaseColumn(tableName, columnName)
+        Return SilaRuntimeSchemaInspector.HasDatabaseColumn(tableName, columnName)
     End Function
 
     Private Shared Function IsWelvezoFeatureEnabled() As Boolean
@@ -127,7 +127,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         End If
 
         Try
-            Dim settingsTable = VelratoSqlExecutor.ExecuteLookup(
+            Dim settingsTable = SilaSqlExecutor.ExecuteLookup(
                 "SELECT TOP 1 ISNULL(SystemEdit_Welvezo, 0) AS SystemEdit_Welvezo FROM TblProgSetting ORDER BY IDNumber",
                 New SqlParameter() {}, Nothing)
             If settingsTable IsNot Nothing AndAlso settingsTable.Rows.Count > 0 Then
@@ -142,7 +142,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
     End Function
 
     Public Shared Function BuildReceiptDetail(plan As SilaQueryPlan, Optional logContext As SilaAiLogContext = Nothing) As String
-        Dim conditions = VelratoSqlFilterBuilder.BuildReceiptsWhere(plan, "a")
+        Dim conditions = SilaSqlFilterBuilder.BuildReceiptsWhere(plan, "a")
         Return BuildReceiptDetailSql(conditions, plan, logContext)
     End Function
 
@@ -162,7 +162,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         If conditions Is Nothing Then conditions = New List(Of String)()
 
         Dim sql As New StringBuilder()
-        sql.AppendLine(VelratoReportOutputPolicy.BuildSelectPrefix(plan, 50))
+        sql.AppendLine(SilaReportOutputPolicy.BuildSelectPrefix(plan, 50))
         sql.AppendLine("  a.EsalID AS ReceiptId,")
         sql.AppendLine("  a.EsalID AS EsalID,")
         sql.AppendLine("  a.DocumentNo AS ReceiptNo,")
@@ -212,19 +212,19 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         sql.AppendLine("LEFT JOIN TblTreeCost tcda ON tcda.TreeCostID = a.TreeCostID_da")
         sql.AppendLine("LEFT JOIN TblCurrency c ON c.CurrID = a.CurrID")
         sql.AppendLine("LEFT JOIN TblUser u ON u.UserNo = a.SaveUser")
-        sql.AppendLine(VelratoSqlFilterBuilder.RenderWhereClause(conditions))
+        sql.AppendLine(SilaSqlFilterBuilder.RenderWhereClause(conditions))
         ' EsalID and DocumentType follow the date so rows sharing a date keep a stable order.
         sql.AppendLine("ORDER BY a.DocumentDate ASC, a.EsalID ASC, a.DocumentType ASC")
         Return sql.ToString().Trim()
     End Function
 
     Public Shared Function BuildReceiptDetailBatchIndex(plan As SilaQueryPlan, Optional logContext As SilaAiLogContext = Nothing) As String
-        Dim conditions = VelratoSqlFilterBuilder.BuildReceiptsWhere(plan, "a")
+        Dim conditions = SilaSqlFilterBuilder.BuildReceiptsWhere(plan, "a")
 
         Dim sql As New StringBuilder()
         ' One row beyond the batch limit is requested so an overflowing match set can be told
         ' apart from one that fills the limit exactly.
-        sql.AppendLine(VelratoReportOutputPolicy.BuildSelectPrefix(plan, VelratoReportOutputPolicy.InvoiceDetailBatchLimit + 1))
+        sql.AppendLine(SilaReportOutputPolicy.BuildSelectPrefix(plan, SilaReportOutputPolicy.InvoiceDetailBatchLimit + 1))
         sql.AppendLine("  a.EsalID AS ReceiptId,")
         sql.AppendLine("  a.DocumentType AS DocumentTypeId,")
         sql.AppendLine("  COALESCE(NULLIF(CONVERT(NVARCHAR(200), s.SheetName), N''), N'') AS DocumentTypeName,")
@@ -241,21 +241,21 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         sql.AppendLine("LEFT JOIN TblTree da ON da.TreeID = a.TreeID_da")
         sql.AppendLine("LEFT JOIN TblTreeCost tcma ON tcma.TreeCostID = a.TreeCostID_ma")
         sql.AppendLine("LEFT JOIN TblTreeCost tcda ON tcda.TreeCostID = a.TreeCostID_da")
-        sql.AppendLine(VelratoSqlFilterBuilder.RenderWhereClause(conditions))
+        sql.AppendLine(SilaSqlFilterBuilder.RenderWhereClause(conditions))
         sql.AppendLine("ORDER BY a.DocumentDate ASC, a.EsalID ASC, a.DocumentType ASC")
         Return sql.ToString().Trim()
     End Function
 
     Public Shared Function BuildInvoiceMovementReport(plan As SilaQueryPlan, Optional logContext As SilaAiLogContext = Nothing) As String
-        Dim conditions = VelratoSqlFilterBuilder.BuildInvoiceMovementWhere(plan, "a", "s", logContext)
+        Dim conditions = SilaSqlFilterBuilder.BuildInvoiceMovementWhere(plan, "a", "s", logContext)
         ' Profit columns require both the plan asking for them and the current user being allowed
         ' to see cost and profit.
-        Dim includeProfit = VelratoBusinessRules.WantsInvoiceProfit(plan) AndAlso
-                            VelratoPermissionService.CanViewCostAndProfit(logContext)
+        Dim includeProfit = SilaBusinessRules.WantsInvoiceProfit(plan) AndAlso
+                            SilaPermissionService.CanViewCostAndProfit(logContext)
         ' Either filter alone, if non-blank, counts as a specific document scope.
         Dim hasSpecificDocumentScope =
-            Not String.IsNullOrWhiteSpace(VelratoSqlFilterBuilder.GetFilterValue(plan, "document_type")) OrElse
-            Not String.IsNullOrWhiteSpace(VelratoSqlFilterBuilder.GetFilterValue(plan, "invoice_form_type_number"))
+            Not String.IsNullOrWhiteSpace(SilaSqlFilterBuilder.GetFilterValue(plan, "document_type")) OrElse
+            Not String.IsNullOrWhiteSpace(SilaSqlFilterBuilder.GetFilterValue(plan, "invoice_form_type_number"))
         Return BuildInvoiceMovementData(plan, conditions, includeProfit, hasSpecificDocumentScope)
     End Function
 
@@ -284,7 +284,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
 
         Dim optionalJoins = ResolveInvoiceMovementJoins(resolvedColumns, includeProfit)
         Dim sql As New StringBuilder()
-        sql.AppendLine(VelratoReportOutputPolicy.BuildSelectPrefix(plan, 50))
+        sql.AppendLine(SilaReportOutputPolicy.BuildSelectPrefix(plan, 50))
         ' A comma follows every expression except the last.
         For i = 0 To selectExpressions.Count - 1
             sql.AppendLine("  " & selectExpressions(i) & If(i < selectExpressions.Count - 1, ",", ""))
@@ -293,7 +293,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         For Each joinClause In optionalJoins
             sql.AppendLine(joinClause)
         Next
-        sql.AppendLine(VelratoSqlFilterBuilder.RenderWhereClause(conditions))
+        sql.AppendLine(SilaSqlFilterBuilder.RenderWhereClause(conditions))
         sql.AppendLine("ORDER BY a.DocumentDate ASC, a.FatoraID ASC, a.DocumentNo ASC")
         Return sql.ToString().Trim()
     End Function
@@ -327,7 +327,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         selectExpressions.Add("profitLine.UnallocatedBase AS [مبالغ غير موزعة على البنود]")
 
         Dim sql As New StringBuilder()
-        sql.AppendLine(VelratoReportOutputPolicy.BuildSelectPrefix(plan, 200))
+        sql.AppendLine(SilaReportOutputPolicy.BuildSelectPrefix(plan, 200))
         For i = 0 To selectExpressions.Count - 1
             sql.AppendLine("  " & selectExpressions(i) & If(i < selectExpressions.Count - 1, ",", ""))
         Next
@@ -343,7 +343,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
             sql.AppendLine(joinClause)
         Next
         sql.AppendLine(VelratoInvoiceProfitCalculationService.BuildLineAllocationApply("a", "h", "profitLine"))
-        sql.AppendLine(VelratoSqlFilterBuilder.RenderWhereClause(conditions))
+        sql.AppendLine(SilaSqlFilterBuilder.RenderWhereClause(conditions))
         sql.AppendLine("ORDER BY a.FatoraID ASC, h.DocumentType ASC, h.ItemID ASC")
         Return sql.ToString().Trim()
     End Function
@@ -360,7 +360,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         ' The date filter applies only when From is given. A missing To repeats From, giving a
         ' single day.
         If plan IsNot Nothing AndAlso plan.DateRange IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(plan.DateRange.From) Then
-            Dim dateScope = VelratoSqlFilterBuilder.GetFilterValue(plan, "invoice_date_scope")
+            Dim dateScope = SilaSqlFilterBuilder.GetFilterValue(plan, "invoice_date_scope")
             ' "sadad" (case-insensitive) filters on DocumentDateSadad; any other value uses
             ' DocumentDate.
             Dim dateColumn = If(String.Equals(dateScope, "sadad", StringComparison.OrdinalIgnoreCase), "a.DocumentDateSadad", "a.DocumentDate")
@@ -373,13 +373,13 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         AppendSalesInvoiceProfitPermissionConditions(conditions)
         ' The document scope is appended to "1=1", so an empty scope still leaves a valid
         ' condition. A non-empty scope must begin with its own connective, such as " AND ...".
-        conditions.Add("1=1" & VelratoAiFinancialReadPolicy.CurrentDocumentScope(logContext, "a", New Integer() {1}, "h"))
+        conditions.Add("1=1" & SilaAiFinancialReadPolicy.CurrentDocumentScope(logContext, "a", New Integer() {1}, "h"))
 
         If plan IsNot Nothing AndAlso plan.Entities IsNot Nothing Then
             ' Missing ids and ids of zero or below add no filter.
             If plan.Entities.Account IsNot Nothing AndAlso plan.Entities.Account.Id.HasValue AndAlso plan.Entities.Account.Id.Value > 0 Then
                 ' The "mandob" role filters on TreeID_Mandob; every other role filters on TreeID.
-                If VelratoSqlFilterBuilder.GetFilterValue(plan, "invoice_account_role").ToLowerInvariant() = "mandob" Then
+                If SilaSqlFilterBuilder.GetFilterValue(plan, "invoice_account_role").ToLowerInvariant() = "mandob" Then
                     conditions.Add("a.TreeID_Mandob = " & plan.Entities.Account.Id.Value.ToString(CultureInfo.InvariantCulture))
                 Else
                     conditions.Add("a.TreeID = " & plan.Entities.Account.Id.Value.ToString(CultureInfo.InvariantCulture))
@@ -407,12 +407,12 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         ' Blank permission conditions are skipped, so they add no restriction.
         If conditions Is Nothing Then Return
 
-        Dim sheetCondition = VelratoPermissionService.BuildCurrentSheetPermissionCondition("a.DocumentType", Nothing, "sales_invoice_profit")
+        Dim sheetCondition = SilaPermissionService.BuildCurrentSheetPermissionCondition("a.DocumentType", Nothing, "sales_invoice_profit")
         If Not String.IsNullOrWhiteSpace(sheetCondition) Then
             conditions.Add(sheetCondition)
         End If
 
-        Dim invoiceOwnerCondition = VelratoPermissionService.BuildCurrentInvoiceOwnerCondition("a.SaveUser", "a.FatoraType", Nothing)
+        Dim invoiceOwnerCondition = SilaPermissionService.BuildCurrentInvoiceOwnerCondition("a.SaveUser", "a.FatoraType", Nothing)
         If Not String.IsNullOrWhiteSpace(invoiceOwnerCondition) Then
             conditions.Add(invoiceOwnerCondition)
         End If

@@ -7,7 +7,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
     End Sub
 
     Public Shared Function BuildSalesLines(plan As SilaQueryPlan) As String
-        Dim where = VelratoSqlFilterBuilder.BuildViewFatoraWhere(plan, "v")
+        Dim where = SilaSqlFilterBuilder.BuildViewFatoraWhere(plan, "v")
         Dim documentDateSql = VelratoSchemaCatalog.GetViewFatoraDocumentDateExpression("v")
         Dim fatoraIdSql = VelratoSchemaCatalog.GetViewFatoraExpression("v", "fatora_id")
         Dim treeNameSql = VelratoSchemaCatalog.GetViewFatoraExpression("v", "tree_name")
@@ -17,7 +17,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         Dim lineTotalSql = VelratoSchemaCatalog.GetViewFatoraExpression("v", "line_total")
 
         Dim sql As New StringBuilder()
-        sql.AppendLine(VelratoReportOutputPolicy.BuildSelectPrefix(plan, 50))
+        sql.AppendLine(SilaReportOutputPolicy.BuildSelectPrefix(plan, 50))
         sql.AppendLine("  " & fatoraIdSql & " AS [رقم الفاتورة],")
         sql.AppendLine("  CAST(" & documentDateSql & " AS date) AS [التاريخ],")
         sql.AppendLine("  " & treeNameSql & " AS [العميل],")
@@ -26,37 +26,37 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         sql.AppendLine("  " & priceSql & " AS [السعر],")
         sql.AppendLine("  " & lineTotalSql & " AS [الإجمالي]")
         sql.AppendLine("FROM ViewFatora v")
-        sql.AppendLine(VelratoSqlFilterBuilder.RenderWhereClause(where))
+        sql.AppendLine(SilaSqlFilterBuilder.RenderWhereClause(where))
         sql.Append("ORDER BY " & documentDateSql & " DESC, " & fatoraIdSql & " DESC")
         Return sql.ToString().TrimEnd()
     End Function
 
     Public Shared Function BuildItemMaster(plan As SilaQueryPlan, Optional logContext As SilaAiLogContext = Nothing) As String
-        Dim where = VelratoSqlFilterBuilder.BuildItemMasterWhere(plan, "i")
-        Dim withCost = VelratoBusinessRules.WantsCost(plan) AndAlso VelratoPermissionService.CanViewCostAndProfit(logContext)
+        Dim where = SilaSqlFilterBuilder.BuildItemMasterWhere(plan, "i")
+        Dim withCost = SilaBusinessRules.WantsCost(plan) AndAlso SilaPermissionService.CanViewCostAndProfit(logContext)
         Dim measure = If(plan.Measure, "").Trim().ToLowerInvariant()
-        Dim queryMode = VelratoBusinessRules.DetermineItemQueryMode(plan)
-        Dim requestedFields = VelratoBusinessRules.GetRequestedItemFields(plan)
+        Dim queryMode = SilaBusinessRules.DetermineItemQueryMode(plan)
+        Dim requestedFields = SilaBusinessRules.GetRequestedItemFields(plan)
         Dim isGenericListReport = String.Equals(If(plan.QueryShape, ""), "list_report", StringComparison.OrdinalIgnoreCase) AndAlso requestedFields.Count > 0
 
         Dim selectColumns = BuildItemMasterColumns(plan, requestedFields, isGenericListReport, withCost, measure, queryMode, logContext)
         ExtractSelectedColumnCaptions(selectColumns)
         Dim sql As New StringBuilder()
-        sql.AppendLine(VelratoReportOutputPolicy.BuildSelectPrefix(plan, 10))
+        sql.AppendLine(SilaReportOutputPolicy.BuildSelectPrefix(plan, 10))
         sql.AppendLine(String.Join("," & vbCrLf, selectColumns.ToArray()))
         sql.AppendLine("FROM TblItem i")
-        sql.AppendLine(VelratoSqlFilterBuilder.RenderWhereClause(where))
+        sql.AppendLine(SilaSqlFilterBuilder.RenderWhereClause(where))
         Dim defaultOrder = If(queryMode = "item_list" AndAlso (measure = "item_balance" OrElse HasFilter(plan, "item_melsavel") OrElse HasFilter(plan, "item_balance") OrElse HasFilter(plan, "reorder_needed")), "i.ItemMelsavel DESC, i.ItemName ASC", "i.ItemName ASC")
-        Dim orderByClause = VelratoSqlOrderBuilder.BuildOrderClause(plan, defaultOrder, New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
+        Dim orderByClause = SilaSqlOrderBuilder.BuildOrderClause(plan, defaultOrder, New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
             {"item_melsavel", GetCanonicalItemExpression("item_balance", "i", "i.ItemMelsavel")},
             {"item_balance", GetCanonicalItemExpression("item_balance", "i", "i.ItemMelsavel")},
             {"item_name", GetCanonicalItemExpression("item_name", "i", "i.ItemName")},
             {"item_id", GetCanonicalItemExpression("item_id", "i", "i.ItemID")},
             {"itemid", GetCanonicalItemExpression("item_id", "i", "i.ItemID")},
-            {"item_price", VelratoBusinessRules.GetDefaultItemPriceSqlExpression("i")},
-            {"item_group", VelratoItemMasterQueryHelper.FilterGroupNameExpression("i")},
-            {"item_category", VelratoItemMasterQueryHelper.CategoryNameExpression("i")},
-            {"item_classification", VelratoItemMasterQueryHelper.FilterClassificationNameExpression("i")},
+            {"item_price", SilaBusinessRules.GetDefaultItemPriceSqlExpression("i")},
+            {"item_group", SilaItemMasterQueryHelper.FilterGroupNameExpression("i")},
+            {"item_category", SilaItemMasterQueryHelper.CategoryNameExpression("i")},
+            {"item_classification", SilaItemMasterQueryHelper.FilterClassificationNameExpression("i")},
             {"item_cost", GetCanonicalItemExpression("item_cost", "i", "i.ItemCost")},
             {"item_reorder_level", GetCanonicalItemExpression("item_reorder_level", "i", "i.ItemMelsavelLow")}
         })
@@ -70,7 +70,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         Dim basisExpr = BuildInventoryValueBasisExpression(ResolveInventoryValueReportBasis(plan))
         Dim useSlahiaSource = ShouldUseInventoryValueSlahiaSource(plan)
         Dim sourceConditions = BuildInventoryValueSourceConditions(plan, useSlahiaSource)
-        sourceConditions.Add("1=1" & VelratoAiFinancialReadPolicy.CurrentStockScope(logContext, "b.StoreID", SelectedInventoryStore(plan)))
+        sourceConditions.Add("1=1" & SilaAiFinancialReadPolicy.CurrentStockScope(logContext, "b.StoreID", SelectedInventoryStore(plan)))
         Dim itemConditions = BuildInventoryValueItemConditions(plan, "a")
         Dim outerConditions = BuildInventoryValueOuterConditions(plan, "r")
         Dim quantitySourceColumn = If(useSlahiaSource, "SlahiaMelsavel", "StoreMelsavel")
@@ -87,7 +87,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         sql.AppendLine("    CAST(ISNULL(SUM(ISNULL(b." & quantitySourceColumn & ", 0)), 0) AS DECIMAL(38,3)) AS StockBalance")
         sql.AppendLine("  FROM " & quantitySourceTable & " b")
         If sourceConditions.Count > 0 Then
-            sql.AppendLine("  " & VelratoSqlFilterBuilder.RenderWhereClause(sourceConditions).Replace(vbCrLf, vbCrLf & "  "))
+            sql.AppendLine("  " & SilaSqlFilterBuilder.RenderWhereClause(sourceConditions).Replace(vbCrLf, vbCrLf & "  "))
         End If
         sql.AppendLine(sourceGroupBy)
         sql.AppendLine("), InventoryRows AS (")
@@ -96,7 +96,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         sql.AppendLine("    COALESCE(NULLIF(CONVERT(NVARCHAR(100), a.ItemCode), N''), CONVERT(NVARCHAR(100), a.ItemID)) AS ItemCode,")
         sql.AppendLine("    ISNULL(a.DefultItemBarcode, N'') AS ItemBarcode,")
         sql.AppendLine("    ISNULL(a.ItemName, N'') AS ItemName,")
-        sql.AppendLine("    " & VelratoItemMasterQueryHelper.CategoryNameExpression("a") & " AS ItemCategory,")
+        sql.AppendLine("    " & SilaItemMasterQueryHelper.CategoryNameExpression("a") & " AS ItemCategory,")
         sql.AppendLine("    ss.StoreID,")
         sql.AppendLine("    ISNULL(st.StoreName, N'') AS StoreName,")
         sql.AppendLine("    ISNULL(u.UnitName, N'') AS UnitName,")
@@ -112,7 +112,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         sql.AppendLine("  LEFT JOIN TblUnity u ON u.ItemID = a.ItemID AND ISNULL(u.UnitDefult, 0) = 1")
         sql.AppendLine("  LEFT JOIN TblCurrency d ON d.CurrID = a.ItemCurrID")
         If itemConditions.Count > 0 Then
-            sql.AppendLine("  " & VelratoSqlFilterBuilder.RenderWhereClause(itemConditions).Replace(vbCrLf, vbCrLf & "  "))
+            sql.AppendLine("  " & SilaSqlFilterBuilder.RenderWhereClause(itemConditions).Replace(vbCrLf, vbCrLf & "  "))
         End If
         sql.AppendLine(")")
 
@@ -138,7 +138,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         sql.AppendLine(String.Join("," & vbCrLf, resultColumns.ToArray()))
         sql.AppendLine("FROM InventoryRows r")
         If outerConditions.Count > 0 Then
-            sql.AppendLine(VelratoSqlFilterBuilder.RenderWhereClause(outerConditions))
+            sql.AppendLine(SilaSqlFilterBuilder.RenderWhereClause(outerConditions))
         End If
         sql.Append("ORDER BY r.ItemID ASC, r.StoreID ASC, r.SlahiaDate ASC")
 
@@ -146,20 +146,20 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
     End Function
 
     Public Shared Function BuildItemMovement(plan As SilaQueryPlan) As String
-        If String.Equals(VelratoSqlFilterBuilder.GetFilterValue(plan, "inventory_movement_mode"), "grouped", StringComparison.OrdinalIgnoreCase) Then
+        If String.Equals(SilaSqlFilterBuilder.GetFilterValue(plan, "inventory_movement_mode"), "grouped", StringComparison.OrdinalIgnoreCase) Then
             Return BuildGroupedItemMovement(plan)
         End If
 
-        Dim conditions = VelratoSqlFilterBuilder.BuildItemMovementWhere(plan, "f", "h", "i", "s")
-        VelratoBusinessRules.IsGenericInventoryMovementRequest(plan)
-        Dim includeCost = VelratoPermissionService.CanViewCostAndProfit(Nothing) AndAlso VelratoBusinessRules.WantsCost(plan)
+        Dim conditions = SilaSqlFilterBuilder.BuildItemMovementWhere(plan, "f", "h", "i", "s")
+        SilaBusinessRules.IsGenericInventoryMovementRequest(plan)
+        Dim includeCost = SilaPermissionService.CanViewCostAndProfit(Nothing) AndAlso SilaBusinessRules.WantsCost(plan)
 
         Return BuildItemMovementData(plan, conditions, includeCost)
     End Function
 
     Friend Shared Function BuildItemMovementData(plan As SilaQueryPlan, conditions As List(Of String), includeCost As Boolean) As String
         Dim sql As New StringBuilder()
-        sql.AppendLine(VelratoReportOutputPolicy.BuildSelectPrefix(plan, 50))
+        sql.AppendLine(SilaReportOutputPolicy.BuildSelectPrefix(plan, 50))
         sql.AppendLine("  CAST(f.DocumentDate AS date) AS MovementDate,")
         sql.AppendLine("  DATEADD(SECOND, DATEDIFF(SECOND, 0, ISNULL(f.SaveTime, CAST('00:00:00' AS time))), CAST(f.DocumentDate AS datetime)) AS SortDocumentDate,")
         sql.AppendLine("  f.FatoraID AS DocumentId,")
@@ -186,20 +186,20 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         sql.AppendLine("  ISNULL(h.IsEntajRow, 0) AS IsProductionRow,")
         sql.AppendLine("  h.IDNumber AS LineId")
         sql.AppendLine("FROM TblFatoraHaraka h")
-        sql.AppendLine(VelratoSqlJoinBuilder.BuildFatoraHarakaJoin("f", "h"))
-        sql.AppendLine(VelratoSqlJoinBuilder.BuildItemJoin("h", "i"))
-        sql.AppendLine(VelratoSqlJoinBuilder.BuildSheetJoin("f", "s"))
+        sql.AppendLine(SilaSqlJoinBuilder.BuildFatoraHarakaJoin("f", "h"))
+        sql.AppendLine(SilaSqlJoinBuilder.BuildItemJoin("h", "i"))
+        sql.AppendLine(SilaSqlJoinBuilder.BuildSheetJoin("f", "s"))
         sql.AppendLine("LEFT JOIN TblStore st ON st.StoreID = h.StoreID")
         sql.AppendLine("LEFT JOIN TblTree t ON t.TreeID = f.TreeID")
-        sql.AppendLine(VelratoSqlFilterBuilder.RenderWhereClause(conditions))
+        sql.AppendLine(SilaSqlFilterBuilder.RenderWhereClause(conditions))
         sql.Append("ORDER BY f.DocumentDate ASC, f.FatoraID ASC, ISNULL(h.IsEntajRow, 0) ASC, h.IDNumber ASC")
 
         Return sql.ToString().TrimEnd()
     End Function
 
     Private Shared Function BuildGroupedItemMovement(plan As SilaQueryPlan) As String
-        Dim conditions = VelratoSqlFilterBuilder.BuildItemMovementWhere(plan, "f", "h", "i", "s")
-        Dim includeCost = VelratoPermissionService.CanViewCostAndProfit(Nothing) AndAlso VelratoBusinessRules.WantsCost(plan)
+        Dim conditions = SilaSqlFilterBuilder.BuildItemMovementWhere(plan, "f", "h", "i", "s")
+        Dim includeCost = SilaPermissionService.CanViewCostAndProfit(Nothing) AndAlso SilaBusinessRules.WantsCost(plan)
         Return BuildGroupedItemMovementData(plan, conditions, includeCost)
     End Function
 
@@ -210,7 +210,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         Dim valueOutgoingSql = "CASE WHEN ISNULL(h.KmiaPay,0)>0 THEN ROUND(h.Sum*h.CurrSarf,4) ELSE 0 END"
 
         Dim sql As New StringBuilder()
-        sql.AppendLine(VelratoReportOutputPolicy.BuildSelectPrefix(plan, 200))
+        sql.AppendLine(SilaReportOutputPolicy.BuildSelectPrefix(plan, 200))
         sql.AppendLine("  i.ItemID AS [رقم الصنف],")
         sql.AppendLine("  ISNULL(NULLIF(h.ItemName, N''), i.ItemName) AS [اسم الصنف],")
         sql.AppendLine("  CAST(SUM(" & qtyIncomingSql & ") AS DECIMAL(28,6)) AS [كمية الوارد],")
@@ -222,12 +222,12 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
             sql.AppendLine(" ,CAST(SUM(CASE WHEN h.__VelratoEffective=1 THEN CASE WHEN h.__VelratoEffectiveValue<0 THEN -h.__VelratoEffectiveValue ELSE 0 END ELSE h.ItemCost*ISNULL(h.KmiaPay,0) END) AS DECIMAL(28,6)) AS [تكلفة الصادر]")
         End If
         sql.AppendLine("FROM TblFatoraHaraka h")
-        sql.AppendLine(VelratoSqlJoinBuilder.BuildFatoraHarakaJoin("f", "h"))
-        sql.AppendLine(VelratoSqlJoinBuilder.BuildItemJoin("h", "i"))
-        sql.AppendLine(VelratoSqlJoinBuilder.BuildSheetJoin("f", "s"))
+        sql.AppendLine(SilaSqlJoinBuilder.BuildFatoraHarakaJoin("f", "h"))
+        sql.AppendLine(SilaSqlJoinBuilder.BuildItemJoin("h", "i"))
+        sql.AppendLine(SilaSqlJoinBuilder.BuildSheetJoin("f", "s"))
         sql.AppendLine("LEFT JOIN TblStore st ON st.StoreID = h.StoreID")
         sql.AppendLine("LEFT JOIN TblTree t ON t.TreeID = f.TreeID")
-        sql.AppendLine(VelratoSqlFilterBuilder.RenderWhereClause(conditions))
+        sql.AppendLine(SilaSqlFilterBuilder.RenderWhereClause(conditions))
         sql.AppendLine("GROUP BY i.ItemID, ISNULL(NULLIF(h.ItemName, N''), i.ItemName)")
         sql.Append("ORDER BY [اسم الصنف] ASC")
 
@@ -236,23 +236,23 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
 
     Public Shared Function BuildInventoryAnalytics(plan As SilaQueryPlan, Optional logContext As SilaAiLogContext = Nothing) As String
         Dim measure = If(plan Is Nothing, "", If(plan.Measure, "")).Trim().ToLowerInvariant()
-        Dim includeProfit = String.Equals(measure, "item_profitability", StringComparison.OrdinalIgnoreCase) AndAlso VelratoPermissionService.CanViewCostAndProfit(logContext)
+        Dim includeProfit = String.Equals(measure, "item_profitability", StringComparison.OrdinalIgnoreCase) AndAlso SilaPermissionService.CanViewCostAndProfit(logContext)
         Dim signedQtySql = "CASE WHEN s.DocumentType=3 THEN -ISNULL(h.Kmia,0) ELSE ISNULL(h.Kmia,0) END"
         Dim salesConditions As New List(Of String) From {
-            VelratoBusinessRules.SoftDeletePredicate("f", "Del"),
-            VelratoBusinessRules.SoftDeletePredicate("s", "Del"),
-            VelratoBusinessRules.WaitingPredicate("f", "DocumentWait"),
+            SilaBusinessRules.SoftDeletePredicate("f", "Del"),
+            SilaBusinessRules.SoftDeletePredicate("s", "Del"),
+            SilaBusinessRules.WaitingPredicate("f", "DocumentWait"),
             "ISNULL(s.StopFatoraHaraka, 0) <> 1",
             "ISNULL(h.HideRow, 0) = 0",
             "s.DocumentType IN (1,3)"
         }
-        salesConditions.Add("1=1" & VelratoAiFinancialReadPolicy.CurrentDocumentScope(logContext, "f", New Integer() {1, 3}, "h"))
+        salesConditions.Add("1=1" & SilaAiFinancialReadPolicy.CurrentDocumentScope(logContext, "f", New Integer() {1, 3}, "h"))
         AppendInventoryAnalyticsDateRange(salesConditions, "f.DocumentDate", plan?.DateRange)
-        Dim sheetPermissionCondition = VelratoPermissionService.BuildCurrentSheetPermissionCondition("f.DocumentType", logContext, "inventory_analytics")
+        Dim sheetPermissionCondition = SilaPermissionService.BuildCurrentSheetPermissionCondition("f.DocumentType", logContext, "inventory_analytics")
         If Not String.IsNullOrWhiteSpace(sheetPermissionCondition) Then
             salesConditions.Add(sheetPermissionCondition)
         End If
-        Dim invoiceOwnerCondition = VelratoPermissionService.BuildCurrentInvoiceOwnerCondition("f.SaveUser", "f.FatoraType", logContext)
+        Dim invoiceOwnerCondition = SilaPermissionService.BuildCurrentInvoiceOwnerCondition("f.SaveUser", "f.FatoraType", logContext)
         If Not String.IsNullOrWhiteSpace(invoiceOwnerCondition) Then
             salesConditions.Add(invoiceOwnerCondition)
         End If
@@ -261,13 +261,13 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
             salesConditions.Add("h.StoreID = " & plan.Entities.Store.Id.Value.ToString(CultureInfo.InvariantCulture))
         End If
 
-        Dim treeCostValue = VelratoSqlFilterBuilder.GetFilterValue(plan, "tree_cost_id")
+        Dim treeCostValue = SilaSqlFilterBuilder.GetFilterValue(plan, "tree_cost_id")
         Dim treeCostId As Decimal = 0D
         If treeCostValue <> "" AndAlso Decimal.TryParse(treeCostValue, NumberStyles.Any, CultureInfo.InvariantCulture, treeCostId) Then
             salesConditions.Add("h.TreeCostID = " & Decimal.Truncate(treeCostId).ToString(CultureInfo.InvariantCulture))
         End If
 
-        Dim itemConditions = VelratoSqlFilterBuilder.BuildItemMasterWhere(plan, "i")
+        Dim itemConditions = SilaSqlFilterBuilder.BuildItemMasterWhere(plan, "i")
         ApplyInventoryAnalyticsMeasureFilters(itemConditions, plan, measure)
         Dim profitColumnSql = If(includeProfit, "SUM(profitLine.MarginBase) AS ProfitValue,", "CAST(NULL AS DECIMAL(38,4)) AS ProfitValue,")
         Dim sql As New StringBuilder()
@@ -279,19 +279,19 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         sql.AppendLine("        " & profitColumnSql)
         sql.AppendLine("        MAX(f.DocumentDate) AS LastSaleDate")
         sql.AppendLine("    FROM TblFatoraHaraka h")
-        sql.AppendLine(VelratoSqlJoinBuilder.BuildFatoraHarakaJoin("f", "h"))
-        sql.AppendLine(VelratoSqlJoinBuilder.BuildSheetJoin("f", "s"))
+        sql.AppendLine(SilaSqlJoinBuilder.BuildFatoraHarakaJoin("f", "h"))
+        sql.AppendLine(SilaSqlJoinBuilder.BuildSheetJoin("f", "s"))
         If includeProfit Then
             sql.AppendLine(VelratoInvoiceProfitCalculationService.BuildLineAllocationApply("f", "h", "profitLine"))
         End If
-        sql.AppendLine(VelratoSqlFilterBuilder.RenderWhereClause(salesConditions))
+        sql.AppendLine(SilaSqlFilterBuilder.RenderWhereClause(salesConditions))
         sql.AppendLine("    GROUP BY h.ItemID")
         sql.AppendLine(")")
 
-        sql.AppendLine(VelratoReportOutputPolicy.BuildSelectPrefix(plan, 50))
+        sql.AppendLine(SilaReportOutputPolicy.BuildSelectPrefix(plan, 50))
         sql.AppendLine("  i.ItemID AS [رقم الصنف],")
         sql.AppendLine("  i.ItemName AS [اسم الصنف],")
-        sql.AppendLine("  " & VelratoItemMasterQueryHelper.CategoryNameExpression("i") & " AS [الفئة],")
+        sql.AppendLine("  " & SilaItemMasterQueryHelper.CategoryNameExpression("i") & " AS [الفئة],")
         sql.AppendLine("  CAST(ISNULL(i.ItemMelsavel, 0) AS DECIMAL(38,3)) AS [الرصيد الحالي],")
         sql.AppendLine("  CAST(ISNULL(sa.SoldQty, 0) AS DECIMAL(38,3)) AS [كمية المبيعات في الفترة],")
         sql.AppendLine("  CAST(ISNULL(sa.SalesValue, 0) AS DECIMAL(38,3)) AS [قيمة المبيعات في الفترة],")
@@ -301,7 +301,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         sql.AppendLine("  CAST(sa.LastSaleDate AS date) AS [آخر تاريخ بيع]")
         sql.AppendLine("FROM TblItem i")
         sql.AppendLine("LEFT JOIN SalesAgg sa ON sa.ItemID = i.ItemID")
-        sql.AppendLine(VelratoSqlFilterBuilder.RenderWhereClause(itemConditions))
+        sql.AppendLine(SilaSqlFilterBuilder.RenderWhereClause(itemConditions))
         sql.Append("ORDER BY " & BuildInventoryAnalyticsOrderBy(plan, measure))
         Return ApplyCurrentStock(sql.ToString().TrimEnd(), plan, logContext)
     End Function
@@ -312,7 +312,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
             Return plan.Entities.Store.Id.Value
         End If
         Dim storeId As Long
-        If Long.TryParse(VelratoSqlFilterBuilder.GetFilterValue(plan, "store_id"), NumberStyles.Integer,
+        If Long.TryParse(SilaSqlFilterBuilder.GetFilterValue(plan, "store_id"), NumberStyles.Integer,
                          CultureInfo.InvariantCulture, storeId) Then
             Return storeId
         End If
@@ -321,7 +321,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
 
     Private Shared Function ApplyCurrentStock(sql As String, plan As SilaQueryPlan, log As SilaAiLogContext) As String
         If Not Regex.IsMatch(sql, "\bi\.ItemMelsavel\b", RegexOptions.IgnoreCase) Then Return sql
-        Dim scope = VelratoAiFinancialReadPolicy.CurrentStockScope(log, "si.StoreID", SelectedInventoryStore(plan))
+        Dim scope = SilaAiFinancialReadPolicy.CurrentStockScope(log, "si.StoreID", SelectedInventoryStore(plan))
         Dim inline = "(SELECT CAST(ISNULL(SUM(ISNULL(si.StoreMelsavel,0)),0) AS decimal(38,3)) FROM dbo.TblStoreItem si " &
                      "WHERE si.ItemID=i.ItemID" & scope & ")"
         Return Regex.Replace(sql, "\bi\.ItemMelsavel\b", inline, RegexOptions.IgnoreCase)

@@ -217,11 +217,11 @@ Public NotInheritable Class VelratoStartupCoordinator
         Try
             ' Nothing is recorded while a branch copy is active.
             If VelratoConnectionSettings.LocalCopyActive Then Return
-            Dim facts = VelratoOfflineDesk.CaptureLicenceFacts()
+            Dim facts = SilaOfflineDesk.CaptureLicenceFacts()
             If facts Is Nothing OrElse Not facts.IsComplete() Then Return
             ' A grouped licence is server-wide, so it must not sign in a branch.
             If facts.Route = "grouped" Then Return
-            Dim grant = VelratoOfflineDesk.CaptureLicenceGrant(facts)
+            Dim grant = SilaOfflineDesk.CaptureLicenceGrant(facts)
             If grant Is Nothing Then Return
             Dim route = facts.Route
             Dim cloudAuthority As DateTime? = Nothing
@@ -241,8 +241,8 @@ Public NotInheritable Class VelratoStartupCoordinator
             Dim licenceUntilUtc As DateTime? = grant.LicenceUntilUtc
             Dim warningDays = grant.WarningDays
             Dim blockDays = grant.BlockDays
-            Dim machineHash = VelratoOfflineDesk.MachineHash()
-            Dim registryScope = VelratoBranchStartupIdentity.RegistryScope(VelratoBranchStartupIdentity.OnlineRegistryConnection())
+            Dim machineHash = SilaOfflineDesk.MachineHash()
+            Dim registryScope = SilaBranchStartupIdentity.RegistryScope(SilaBranchStartupIdentity.OnlineRegistryConnection())
             ' Fire and forget: the task is not awaited and its failures are dropped.
             Task.Run(
                 Sub()
@@ -268,7 +268,7 @@ Public NotInheritable Class VelratoStartupCoordinator
                 ' A deferred shell transition can complete after the company was
                 ' closed; never restart user services against a dropped scope.
                 If mainForm.IsDisposed OrElse mainForm.ShellDisplayState = VelratoMainFormShellState.CompanySelection Then Return
-                VelratoRuntimeServiceCoordinator.StartUserScope(mainForm)
+                SilaRuntimeServiceCoordinator.StartUserScope(mainForm)
                 QueueSilentLicenseRefresh(mainForm)
                 StartLicenseMonitor(mainForm)
             End Sub
@@ -456,15 +456,15 @@ Public NotInheritable Class VelratoStartupCoordinator
                 phase = "إغلاق جلسة الشركة السابقة"
                 ' The previous company's services stop and its licence company is cleared before
                 ' the new licence company is selected.
-                VelratoRuntimeServiceCoordinator.StopUserScope(mainForm)
-                Await VelratoRuntimeServiceCoordinator.ResetCompanyScopeAsync()
+                SilaRuntimeServiceCoordinator.StopUserScope(mainForm)
+                Await SilaRuntimeServiceCoordinator.ResetCompanyScopeAsync()
                 VelratoActivationRuntime.ClearLicenseCompany()
                 mainForm.PrepareForReauthentication()
                 phase = "اختيار سياق ترخيص الشركة"
                 If localProfile Is Nothing Then
                     VelratoActivationRuntime.SelectLicenseCompany(configurationConnection, selectedRegistryKey)
                 Else
-                    Dim branchIdentity = VelratoBranchStartupIdentity.Resolve(localProfile, configurationConnection, selectedRegistryKey, False)
+                    Dim branchIdentity = SilaBranchStartupIdentity.Resolve(localProfile, configurationConnection, selectedRegistryKey, False)
                     ' This is thrown into the catch below, so the user sees it through the startup
                     ' failure text for this phase.
                     If branchIdentity Is Nothing Then Throw New InvalidOperationException("هذا الجهاز لم يفتح الشركة والاتصال متاح بعد آخر تحديث. انتظر عودة الاتصال وافتح الشركة مرة واحدة، وبعدها يكمل العمل على الفرع عند أي انقطاع.")
@@ -497,10 +497,10 @@ Public NotInheritable Class VelratoStartupCoordinator
                 ' never overwrite a good device identity with a transient reading.
                 If localProfile Is Nothing Then
                     RecordBranchLicenceConfirmation()
-                    VelratoBranchStartupIdentity.RememberCurrent(selectedRegistryKey)
+                    SilaBranchStartupIdentity.RememberCurrent(selectedRegistryKey)
                 End If
                 phase = "تحميل إعدادات وخدمات الشركة"
-                VelratoRuntimeServiceCoordinator.StartCompanyScope()
+                SilaRuntimeServiceCoordinator.StartCompanyScope()
                 StartLicenseMonitor(mainForm)
                 phase = "تحميل شاشة الدخول والتحقق من المستخدم"
                 Dim loginForm As New FrmLogin()
@@ -531,7 +531,7 @@ Public NotInheritable Class VelratoStartupCoordinator
                 phase = "تجهيز جلسة المستخدم"
                 VelratoSessionContext.Refresh(0)
                 ' The confirmed interactive sign-in is this device's local roster.
-                VelratoBranchFallback.CaptureOnlineSignIn()
+                SilaBranchFallback.CaptureOnlineSignIn()
                 ' The licence is checked again for the signed-in user, right after this guard is
                 ' reset.
                 GlobalVariables.ResetActivationInitializationGuard()
@@ -580,7 +580,7 @@ Public NotInheritable Class VelratoStartupCoordinator
             Try
                 ' Read before user services stop, while the current user is still set.
                 RememberCurrentLoginUser()
-                VelratoRuntimeServiceCoordinator.StopUserScope(mainForm)
+                SilaRuntimeServiceCoordinator.StopUserScope(mainForm)
                 mainForm.PrepareForReauthentication()
                 ' The monitor runs while the login dialog is open, so a licence change during
                 ' sign-in still returns to selection.
@@ -605,7 +605,7 @@ Public NotInheritable Class VelratoStartupCoordinator
                     Return
                 End If
                 VelratoSessionContext.Refresh(0)
-                VelratoBranchFallback.CaptureOnlineSignIn()
+                SilaBranchFallback.CaptureOnlineSignIn()
                 GlobalVariables.ResetActivationInitializationGuard()
                 If Not Await EnsureLicenseReady(mainForm, False) Then
                     If IsFinalExitRequested OrElse mainForm.IsDisposed Then Return
@@ -653,21 +653,21 @@ Public NotInheritable Class VelratoStartupCoordinator
                 If toLocal Then
                     If localProfile Is Nothing Then localProfile = VelratoBranchProfileStore.TryLoad(registryKey)
                     ' Keep the profile's remembered identity in step with the run just captured.
-                    Dim runIdentity = VelratoBranchStartupIdentity.CaptureCurrent(registryKey)
+                    Dim runIdentity = SilaBranchStartupIdentity.CaptureCurrent(registryKey)
                     If localProfile IsNot Nothing AndAlso runIdentity IsNot Nothing Then
                         localProfile.RememberedIdentity = runIdentity
                     End If
-                    identity = VelratoBranchStartupIdentity.Resolve(localProfile, configurationConnection, registryKey, False)
+                    identity = SilaBranchStartupIdentity.Resolve(localProfile, configurationConnection, registryKey, False)
                     If identity Is Nothing Then
                         unresolvedIdentity = True
                         Throw New InvalidOperationException("هذا الجهاز لم يفتح الشركة والاتصال متاح بعد آخر تحديث. انتظر عودة الاتصال وافتح الشركة مرة واحدة، وبعدها يكمل العمل على الفرع عند أي انقطاع.")
                     End If
                 Else
-                    identity = Await VelratoBranchStartupIdentity.ReadOnlineAsync(configurationConnection, registryKey)
+                    identity = Await SilaBranchStartupIdentity.ReadOnlineAsync(configurationConnection, registryKey)
                     If previousCopy IsNot Nothing Then
                         ' Read before the handoff, while the branch session is still live, for use
                         ' by the rollback below.
-                        rollbackPassword = Await Task.Run(Function() VelratoBranchFallback.SilentPasswordFor(previousCopy))
+                        rollbackPassword = Await Task.Run(Function() SilaBranchFallback.SilentPasswordFor(previousCopy))
                     End If
                 End If
                 ' Checked before any session state changes, so leaving here keeps the current
@@ -677,21 +677,21 @@ Public NotInheritable Class VelratoStartupCoordinator
                 ' Remember where this device was before it may drop, so the session
                 ' can come home. A move back online restores that preference.
                 If toLocal Then
-                    VelratoBranchSession.BranchBeforeOutage = CurrentBranchID
-                    VelratoBranchSession.PreferredBranchID = If(localProfile Is Nothing, 0, localProfile.BranchID)
-                ElseIf VelratoBranchSession.BranchBeforeOutage > 0 Then
-                    VelratoBranchSession.PreferredBranchID = VelratoBranchSession.BranchBeforeOutage
-                    VelratoBranchSession.BranchBeforeOutage = 0
+                    SilaBranchSession.BranchBeforeOutage = CurrentBranchID
+                    SilaBranchSession.PreferredBranchID = If(localProfile Is Nothing, 0, localProfile.BranchID)
+                ElseIf SilaBranchSession.BranchBeforeOutage > 0 Then
+                    SilaBranchSession.PreferredBranchID = SilaBranchSession.BranchBeforeOutage
+                    SilaBranchSession.BranchBeforeOutage = 0
                 ElseIf previousCopy IsNot Nothing Then
-                    VelratoBranchSession.PreferredBranchID = previousCopy.BranchID
+                    SilaBranchSession.PreferredBranchID = previousCopy.BranchID
                 End If
                 CancelSilentLicenseRefresh()
                 ' From here the old session is being torn down, and a later failure can no longer
                 ' just return False.
                 reachedRuntimeHandoff = True
                 stage = "إغلاق خدمات الجلسة السابقة"
-                VelratoRuntimeServiceCoordinator.StopUserScope(mainForm)
-                Await VelratoRuntimeServiceCoordinator.ResetCompanyScopeAsync()
+                SilaRuntimeServiceCoordinator.StopUserScope(mainForm)
+                Await SilaRuntimeServiceCoordinator.ResetCompanyScopeAsync()
                 ' Only a move to a branch clears the licence company at this point.
                 If toLocal Then VelratoActivationRuntime.ClearLicenseCompany()
                 mainForm.PrepareForReauthentication()
@@ -715,7 +715,7 @@ Public NotInheritable Class VelratoStartupCoordinator
                     ' A successful online sign-in remembers this branch, so the next
                     ' outage needs no selection at all.
                     RecordBranchLicenceConfirmation()
-                    VelratoBranchStartupIdentity.RememberCurrent(registryKey)
+                    SilaBranchStartupIdentity.RememberCurrent(registryKey)
                     ' Only after the branch is confirmed open is a document held for it replayed.
                     Await ReplayBranchReleasesAsync(registryKey)
                 End If
@@ -739,15 +739,15 @@ Public NotInheritable Class VelratoStartupCoordinator
             ' A failed move to the online company goes back to the branch copy it left.
             If Not toLocal AndAlso previousCopy IsNot Nothing Then
                 Try
-                    VelratoRuntimeServiceCoordinator.StopUserScope(mainForm)
-                    Await VelratoRuntimeServiceCoordinator.ResetCompanyScopeAsync()
+                    SilaRuntimeServiceCoordinator.StopUserScope(mainForm)
+                    Await SilaRuntimeServiceCoordinator.ResetCompanyScopeAsync()
                     VelratoActivationRuntime.ClearLicenseCompany()
                     mainForm.PrepareForReauthentication()
-                    Dim restoreIdentity = VelratoBranchStartupIdentity.Resolve(previousCopy, configurationConnection, registryKey, False)
+                    Dim restoreIdentity = SilaBranchStartupIdentity.Resolve(previousCopy, configurationConnection, registryKey, False)
                     If restoreIdentity Is Nothing Then Throw New InvalidOperationException("هذا الجهاز لم يفتح الشركة والاتصال متاح بعد آخر تحديث. انتظر عودة الاتصال وافتح الشركة مرة واحدة، وبعدها يكمل العمل على الفرع عند أي انقطاع.")
                     Await Task.Run(Sub() VelratoActivationRuntime.SelectBranchLicenseCompany(configurationConnection, registryKey, restoreIdentity, previousCopy.RememberedIdentity.SelectionDigest))
-                    VelratoBranchFallback.BindLocalGlobals(previousCopy, previousCopy.ConnectionString(15))
-                    VelratoBranchSession.PreferredBranchID = previousCopy.BranchID
+                    SilaBranchFallback.BindLocalGlobals(previousCopy, previousCopy.ConnectionString(15))
+                    SilaBranchSession.PreferredBranchID = previousCopy.BranchID
                     ' A restored branch session still returns False, because the requested switch
                     ' did not happen.
                     If Await FinishConnectionSwitch(mainForm, rollbackPassword, False) Then Return False
@@ -761,7 +761,7 @@ Public NotInheritable Class VelratoStartupCoordinator
             Return False
         Finally
             ' The preferred branch only lives for this handoff.
-            VelratoBranchSession.PreferredBranchID = 0
+            SilaBranchSession.PreferredBranchID = 0
             mainForm.CancelWorkspaceLoginPresentation()
             ' Cleared here as well, because FinishConnectionSwitch can throw while its login
             ' dialog is still recorded.
@@ -780,14 +780,14 @@ Public NotInheritable Class VelratoStartupCoordinator
         If Not Await EnsureLicenseReady(mainForm, False) Then Return False
         ' A user added after the local copy was refreshed is missing there;
         ' tell the operator once.
-        If toLocalCopy AndAlso VelratoBranchFallback.CopyUserMissing Then
+        If toLocalCopy AndAlso SilaBranchFallback.CopyUserMissing Then
             ' Reset before the notice, so the notice is shown only once.
-            VelratoBranchFallback.CopyUserMissing = False
+            SilaBranchFallback.CopyUserMissing = False
             VelratoOfflineDialogs.NoticeOne(mainForm, "العمل على الفرع",
                 "هذا المستخدم أُضيف بعد آخر تحديث للنسخة. ادخل بمستخدم آخر أو انتظر الاتصال.",
                 VelratoOfflineDialogs.DialogIcon.Information)
         End If
-        VelratoRuntimeServiceCoordinator.StartCompanyScope()
+        SilaRuntimeServiceCoordinator.StartCompanyScope()
         StartLicenseMonitor(mainForm)
         Dim loginForm As New FrmLogin()
         Dim result As DialogResult
@@ -807,7 +807,7 @@ Public NotInheritable Class VelratoStartupCoordinator
         If IsFinalExitRequested OrElse mainForm.IsDisposed Then Return False
         If result <> DialogResult.OK Then Return False
         VelratoSessionContext.Refresh(0)
-        VelratoBranchFallback.CaptureOnlineSignIn()
+        SilaBranchFallback.CaptureOnlineSignIn()
         GlobalVariables.ResetActivationInitializationGuard()
         If Not Await EnsureLicenseReady(mainForm, False) Then Return False
         mainForm.PrepareCriticalUserServicesBeforeDisplay()
@@ -823,7 +823,7 @@ Public NotInheritable Class VelratoStartupCoordinator
         If VelratoBranchProfileStore.TryLoad(company) Is Nothing OrElse
            OBJ.SQLconn Is Nothing Then Return
         Try
-            Await VelratoOutageDocuments.ReplayAsync(
+            Await SilaOutageDocuments.ReplayAsync(
                 company, OBJ.SQLconn.ConnectionString)
         Catch ex As Exception When TypeOf ex IsNot
             OutOfMemoryException
@@ -842,7 +842,7 @@ Public NotInheritable Class VelratoStartupCoordinator
         ' A verified branch grant is the trust for an offline branch: it vouches
         ' that this company holds a valid licence even when its cloud lease could
         ' not be refreshed.
-        If VelratoBranchStartupIdentity.RequiresCloudGrant(VelratoConnectionSettings.LocalCopy) Then
+        If SilaBranchStartupIdentity.RequiresCloudGrant(VelratoConnectionSettings.LocalCopy) Then
             Dim branchGrant = Await TryBranchGrantAtStartup()
             If branchGrant IsNot Nothing Then Return True
             VelratoOfflineDialogs.NoticeOne(mainForm, "ترخيص الشركة", "تعذر تأكيد ترخيص هذه الشركة دون اتصال.", VelratoOfflineDialogs.DialogIcon.Information)
@@ -856,11 +856,11 @@ Public NotInheritable Class VelratoStartupCoordinator
         Else
             licenseResult = VelratoActivationRuntime.EnsureLocalLicenseInitialized(False, Nothing, False)
         End If
-        If licenseResult.Status = VelratoLocalLicenseInitializationStatus.Ready Then Return True
+        If licenseResult.Status = SilaLocalLicenseInitializationStatus.Ready Then Return True
         ' A branch has no cloud to consult; its own grant can still vouch for the
         ' licence when the local data file could not be read.
         If VelratoConnectionSettings.LocalCopyActive Then
-            Dim branchGrant = VelratoBranchStartupIdentity.MayUseGrant(licenseResult) AndAlso
+            Dim branchGrant = SilaBranchStartupIdentity.MayUseGrant(licenseResult) AndAlso
                                (Await TryBranchGrantAtStartup()) IsNot Nothing
             If branchGrant Then Return True
             Dim unverifiable = If(String.IsNullOrWhiteSpace(licenseResult.Message),
@@ -882,8 +882,8 @@ Public NotInheritable Class VelratoStartupCoordinator
                 Trace.WriteLine("Cloud startup renewal: " & ex.GetType().Name)
             End Try
             licenseResult = VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
-            If licenseResult.Status = VelratoLocalLicenseInitializationStatus.Ready Then Return True
-            If VelratoBranchStartupIdentity.MayUseGrant(licenseResult) AndAlso
+            If licenseResult.Status = SilaLocalLicenseInitializationStatus.Ready Then Return True
+            If SilaBranchStartupIdentity.MayUseGrant(licenseResult) AndAlso
                (Await TryBranchGrantAtStartup()) IsNot Nothing Then
                 Return True
             End If
@@ -892,36 +892,36 @@ Public NotInheritable Class VelratoStartupCoordinator
         End If
         ' Load and device failures are retried after waits of 0.5, 2 and 5 seconds. That is up to
         ' 7.5 seconds of waiting and four reads in all.
-        If licenseResult.Status = VelratoLocalLicenseInitializationStatus.LoadFailed OrElse
-           licenseResult.Status = VelratoLocalLicenseInitializationStatus.DeviceUnavailable Then
+        If licenseResult.Status = SilaLocalLicenseInitializationStatus.LoadFailed OrElse
+           licenseResult.Status = SilaLocalLicenseInitializationStatus.DeviceUnavailable Then
             Await Task.Delay(500)
             licenseResult = VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
-            If licenseResult.Status = VelratoLocalLicenseInitializationStatus.Ready Then Return True
+            If licenseResult.Status = SilaLocalLicenseInitializationStatus.Ready Then Return True
         End If
-        If licenseResult.Status = VelratoLocalLicenseInitializationStatus.LoadFailed OrElse
-           licenseResult.Status = VelratoLocalLicenseInitializationStatus.DeviceUnavailable Then
+        If licenseResult.Status = SilaLocalLicenseInitializationStatus.LoadFailed OrElse
+           licenseResult.Status = SilaLocalLicenseInitializationStatus.DeviceUnavailable Then
             Await Task.Delay(2000)
             licenseResult = VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
-            If licenseResult.Status = VelratoLocalLicenseInitializationStatus.Ready Then Return True
+            If licenseResult.Status = SilaLocalLicenseInitializationStatus.Ready Then Return True
             Await Task.Delay(5000)
             licenseResult = VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
-            If licenseResult.Status = VelratoLocalLicenseInitializationStatus.Ready Then Return True
+            If licenseResult.Status = SilaLocalLicenseInitializationStatus.Ready Then Return True
         End If
         ' A clock fault that the centre confirms online gets one more local try.
-        If licenseResult.Status <> VelratoLocalLicenseInitializationStatus.Ready AndAlso
+        If licenseResult.Status <> SilaLocalLicenseInitializationStatus.Ready AndAlso
            licenseResult.IsTransient AndAlso IsClockReason(licenseResult.ReasonCode) AndAlso
            VelratoActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Startup, 8, Nothing).AuthorityKind = VelratoLicenseRefreshAuthorityKind.Authoritative Then
             ' The online call happens only when the three earlier conditions hold, because AndAlso
             ' short-circuits.
             Dim tamperRetry = VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
-            If tamperRetry.Status = VelratoLocalLicenseInitializationStatus.Ready Then
+            If tamperRetry.Status = SilaLocalLicenseInitializationStatus.Ready Then
                 VelratoActivationLog.Note("Startup", "License", "CLOCK_REPAIRED_ONLINE", Nothing)
                 Return True
             End If
             licenseResult = tamperRetry
         End If
         ' An automatic pass must not request a new activation code.
-        If automatic AndAlso licenseResult.Status = VelratoLocalLicenseInitializationStatus.LoadFailed Then
+        If automatic AndAlso licenseResult.Status = SilaLocalLicenseInitializationStatus.LoadFailed Then
             ' This reaches StartCompanySession's catch, which logs it and, for an automatic open,
             ' returns to selection without a message box.
             Throw New InvalidOperationException("Automatic license load is temporarily unavailable.")
@@ -929,8 +929,8 @@ Public NotInheritable Class VelratoStartupCoordinator
         ' Transient load or device failures stop here with a notice and never reach the activation
         ' screen.
         If licenseResult.IsTransient Then
-            If licenseResult.Status = VelratoLocalLicenseInitializationStatus.LoadFailed OrElse
-               licenseResult.Status = VelratoLocalLicenseInitializationStatus.DeviceUnavailable Then
+            If licenseResult.Status = SilaLocalLicenseInitializationStatus.LoadFailed OrElse
+               licenseResult.Status = SilaLocalLicenseInitializationStatus.DeviceUnavailable Then
                 ' Explain in the system's own words before stepping aside, then
                 ' leave selection open for another company or a later retry.
                 ShowActivationNotice(mainForm, licenseResult.Message,
@@ -938,14 +938,14 @@ Public NotInheritable Class VelratoStartupCoordinator
                 Return False
             End If
         End If
-        If licenseResult.Status = VelratoLocalLicenseInitializationStatus.AuthoritativeStop OrElse
-           licenseResult.Status = VelratoLocalLicenseInitializationStatus.InvalidOrExpired OrElse
-           licenseResult.Status = VelratoLocalLicenseInitializationStatus.DeviceVerificationRequired Then
+        If licenseResult.Status = SilaLocalLicenseInitializationStatus.AuthoritativeStop OrElse
+           licenseResult.Status = SilaLocalLicenseInitializationStatus.InvalidOrExpired OrElse
+           licenseResult.Status = SilaLocalLicenseInitializationStatus.DeviceVerificationRequired Then
             ' One online refresh is made. Only an authoritative answer followed by a Ready local
             ' read accepts the licence.
             Dim refreshResult = VelratoActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Startup, 8, Nothing)
             If refreshResult.AuthorityKind = VelratoLicenseRefreshAuthorityKind.Authoritative AndAlso
-               VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False).Status = VelratoLocalLicenseInitializationStatus.Ready Then
+               VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False).Status = SilaLocalLicenseInitializationStatus.Ready Then
                 Return True
             End If
             ' Report the center's definitive answer rather than the stale local
@@ -957,15 +957,15 @@ Public NotInheritable Class VelratoStartupCoordinator
                                  licenseResult.Status.ToString(), licenseResult.IsTransient AndAlso Not stopMessage)
             ' A transient failure returns to selection instead of opening activation.
             If licenseResult.IsTransient AndAlso Not stopMessage Then Return False
-        ElseIf licenseResult.Status = VelratoLocalLicenseInitializationStatus.LoadFailed OrElse
-               licenseResult.Status = VelratoLocalLicenseInitializationStatus.DeviceMismatch OrElse
-               licenseResult.Status = VelratoLocalLicenseInitializationStatus.DeviceUnavailable Then
+        ElseIf licenseResult.Status = SilaLocalLicenseInitializationStatus.LoadFailed OrElse
+               licenseResult.Status = SilaLocalLicenseInitializationStatus.DeviceMismatch OrElse
+               licenseResult.Status = SilaLocalLicenseInitializationStatus.DeviceUnavailable Then
             ' Surface the actual cause in system words, once, when the device cannot
             ' use its stored proof and activation will have to restore or replace it.
             ShowActivationNotice(mainForm, licenseResult.Message, licenseResult.Status.ToString(), licenseResult.IsTransient)
         End If
         ' A branch whose licence is in its grant does not need the activation screen.
-        If VelratoBranchStartupIdentity.MayUseGrant(licenseResult) AndAlso
+        If SilaBranchStartupIdentity.MayUseGrant(licenseResult) AndAlso
            (Await TryBranchGrantAtStartup()) IsNot Nothing Then Return True
         ' Cancelling activation refuses the licence without closing or restarting the application.
         ' After OK, the licence must read Ready again to count.
@@ -975,7 +975,7 @@ Public NotInheritable Class VelratoStartupCoordinator
             If activateForm.ShowDialog(mainForm) <> DialogResult.OK Then Return False
         End Using
         licenseResult = VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
-        Return licenseResult.Status = VelratoLocalLicenseInitializationStatus.Ready
+        Return licenseResult.Status = SilaLocalLicenseInitializationStatus.Ready
     End Function
 
     ' Checks whether this machine holds a valid branch grant for the open
@@ -988,7 +988,7 @@ Public NotInheritable Class VelratoStartupCoordinator
             ' On a branch copy, the grant is looked up for the copy's own company database, not
             ' for the session's DataBaseName.
             If VelratoConnectionSettings.LocalCopyActive Then company = VelratoConnectionSettings.LocalCopy.CompanyDatabase
-            machineHash = VelratoOfflineDesk.MachineHash()
+            machineHash = SilaOfflineDesk.MachineHash()
         Catch
         End Try
         ' Without a company name or a machine hash, no database is touched and the result is no
@@ -1004,7 +1004,7 @@ Public NotInheritable Class VelratoStartupCoordinator
                                               ' A grant is honoured only over a branch database
                                               ' connection.
                                               If Not VelratoBranchLicenceRuntime.IsBranchDatabase(connectionString) Then Return Nothing
-                                              Dim grantDecision = VelratoBranchStartupIdentity.GrantDecision(company, VelratoBranchStartupIdentity.OnlineRegistryConnection(), machineHash, False)
+                                              Dim grantDecision = SilaBranchStartupIdentity.GrantDecision(company, SilaBranchStartupIdentity.OnlineRegistryConnection(), machineHash, False)
                                               If grantDecision Is Nothing OrElse Not grantDecision.Allowed Then Return Nothing
                                               VelratoBranchLicence.MarkSeen(Nothing, company, DateTime.UtcNow)
                                               VelratoActivationLog.Note("Branch", "Licence", "GRANT_HONOURED", Nothing)
@@ -1024,13 +1024,13 @@ Public NotInheritable Class VelratoStartupCoordinator
     ''' any cancel or queue during the pass discard its result.
     ''' </summary>
     Private Shared Async Sub CheckLicenseDuringSession(mainForm As FrmMain)
-        If VelratoCompanyLinkState.IsLost OrElse _licenseMonitorBusy OrElse mainForm Is Nothing OrElse mainForm.IsDisposed Then Return
+        If SilaCompanyLinkState.IsLost OrElse _licenseMonitorBusy OrElse mainForm Is Nothing OrElse mainForm.IsDisposed Then Return
         _licenseMonitorBusy = True
         Dim refreshGeneration = Volatile.Read(_silentLicenseRefreshGeneration)
         Dim licenseWork = VelratoActivationRuntime.CaptureLicenseWork()
         Dim refreshFailed = False
         Try
-            If VelratoBranchStartupIdentity.RequiresCloudGrant(VelratoConnectionSettings.LocalCopy) Then
+            If SilaBranchStartupIdentity.RequiresCloudGrant(VelratoConnectionSettings.LocalCopy) Then
                 ' A branch that needs its cloud grant keeps the session only while the grant holds.
                 Dim branchDecision = Await TryBranchGrantAtStartup()
                 ' A newer generation or a valid grant leaves the session alone. Only a missing
@@ -1051,7 +1051,7 @@ Public NotInheritable Class VelratoStartupCoordinator
             Dim licenseResult = Await Task.Run(Function() VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, licenseWork, True))
             ' Rechecked after the await, because the link, the form or the generation may have
             ' changed while the licence was read off the UI thread.
-            If VelratoCompanyLinkState.IsLost OrElse mainForm.IsDisposed OrElse refreshGeneration <> Volatile.Read(_silentLicenseRefreshGeneration) OrElse Not VelratoActivationRuntime.IsLicenseInitializationCurrent(licenseResult) Then Return
+            If SilaCompanyLinkState.IsLost OrElse mainForm.IsDisposed OrElse refreshGeneration <> Volatile.Read(_silentLicenseRefreshGeneration) OrElse Not VelratoActivationRuntime.IsLicenseInitializationCurrent(licenseResult) Then Return
             ' While a confirmed stop is pending or being handled, this pass does not act on its
             ' own reading. A pending stop is handed to the UI handler here.
             If _confirmedStop.IsPendingOrInFlight Then
@@ -1060,9 +1060,9 @@ Public NotInheritable Class VelratoStartupCoordinator
                 End If
                 Return
             End If
-            If licenseResult.Status <> VelratoLocalLicenseInitializationStatus.Ready Then
+            If licenseResult.Status <> SilaLocalLicenseInitializationStatus.Ready Then
                 ' On a branch, its own grant can vouch for the session's licence.
-                If VelratoConnectionSettings.LocalCopyActive AndAlso VelratoBranchStartupIdentity.MayUseGrant(licenseResult) Then
+                If VelratoConnectionSettings.LocalCopyActive AndAlso SilaBranchStartupIdentity.MayUseGrant(licenseResult) Then
                     Dim branchDecision = Await TryBranchGrantAtStartup()
                     If refreshGeneration <> Volatile.Read(_silentLicenseRefreshGeneration) OrElse branchDecision IsNot Nothing Then Return
                 End If
@@ -1152,7 +1152,7 @@ Public NotInheritable Class VelratoStartupCoordinator
         Try
             ' Company services are stopped before the current screens so a stopped
             ' code cannot leave protected work running.
-            Await VelratoRuntimeServiceCoordinator.ResetCompanyScopeAsync()
+            Await SilaRuntimeServiceCoordinator.ResetCompanyScopeAsync()
             If mainForm.IsDisposed Then Return
             ShowActivationNotice(mainForm, stoppedResult.Message, "AuthoritativeStop", False)
             Using activateForm As New frmActivate()
@@ -1161,8 +1161,8 @@ Public NotInheritable Class VelratoStartupCoordinator
                 ' A successful re-activation that reads Ready restarts only the company services
                 ' and keeps the session.
                 If activateForm.ShowDialog(mainForm) = DialogResult.OK Then
-                    If VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False).Status = VelratoLocalLicenseInitializationStatus.Ready Then
-                        VelratoRuntimeServiceCoordinator.StartCompanyScope()
+                    If VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False).Status = SilaLocalLicenseInitializationStatus.Ready Then
+                        SilaRuntimeServiceCoordinator.StartCompanyScope()
                         Return
                     End If
                 End If
@@ -1179,7 +1179,7 @@ Public NotInheritable Class VelratoStartupCoordinator
     Public Shared Async Function SwitchToCompanySelection(mainForm As FrmMain) As Task
         ' Ignored during a startup, a switch, a return or a final exit.
         If _isBusy OrElse _returningToSelection OrElse IsFinalExitRequested Then Return
-        VelratoRuntimeServiceCoordinator.StopUserScope(mainForm)
+        SilaRuntimeServiceCoordinator.StopUserScope(mainForm)
         Await ReturnToCompanySelection(FrmChoseCombany, mainForm)
         ' The cache is cleared only after the session is gone.
         VelratoReadOnlyDataLoader.ClearSessionCache()
@@ -1205,10 +1205,10 @@ Public NotInheritable Class VelratoStartupCoordinator
             ' Refresh work is cancelled before company services reset, so no refresh result lands
             ' on the company being closed.
             CancelSilentLicenseRefresh()
-            Await VelratoRuntimeServiceCoordinator.ResetCompanyScopeAsync()
+            Await SilaRuntimeServiceCoordinator.ResetCompanyScopeAsync()
             VelratoActivationRuntime.ClearLicenseCompany()
-            VelratoBranchFallback.EndLocalSession()
-            VelratoBranchFallback.ForgetOnlineSignIn()
+            SilaBranchFallback.EndLocalSession()
+            SilaBranchFallback.ForgetOnlineSignIn()
             ' Close the company connection held by the cloud session.
             If VelratoCloudRuntime.IsOnline Then
                 If OBJ.SQLconn IsNot Nothing Then

@@ -41,9 +41,9 @@ Public NotInheritable Class VelratoStartupSchemaGate
     ''' touches this gate.
     ''' </summary>
     Shared Sub New()
-        VelratoWhatsAppMigrationService.SchemaRememberedProbe =
+        SilaWhatsAppMigrationService.SchemaRememberedProbe =
             Function(connectionString As String) IsEnsureRemembered("VelratoWhatsAppMigrationService.EnsureSchema", connectionString)
-        VelratoWhatsAppMigrationService.SchemaEnsuredNotifier =
+        SilaWhatsAppMigrationService.SchemaEnsuredNotifier =
             Sub(connectionString As String)
                 RememberEnsure("VelratoWhatsAppMigrationService.EnsureSchema", connectionString)
             End Sub
@@ -57,7 +57,7 @@ Public NotInheritable Class VelratoStartupSchemaGate
             ' Never let telemetry wiring weaken the schema gate.
         End Try
         ' A schema repair must not be followed by a stale all-clear remembered earlier.
-        VelratoPermissionV2SchemaService.SchemaStaleNotifier = AddressOf Forget
+        SilaPermissionV2SchemaService.SchemaStaleNotifier = AddressOf Forget
     End Sub
 
     ''' <summary>Clears both the process-local and durable stamp.</summary>

@@ -43,7 +43,7 @@ Public Class VelratoStoreLookup
                     Return
                 End If
 
-                VelratoStoreDesktop.TryAction(AddressOf Search)
+                SilaStoreDesktop.TryAction(AddressOf Search)
             End Sub
 
         AddHandler nameEditor.KeyDown,
@@ -51,7 +51,7 @@ Public Class VelratoStoreLookup
                 If e.KeyCode = Keys.F4 OrElse e.KeyCode = Keys.Return Then
                     ' Keeps F4 and Enter from also reaching the editor once the search is started.
                     e.SuppressKeyPress = True
-                    VelratoStoreDesktop.TryAction(AddressOf Search)
+                    SilaStoreDesktop.TryAction(AddressOf Search)
                     Return
                 End If
 

@@ -27,7 +27,7 @@ Partial Class VelratoStoreSettingsControl
         body = New Panel With {.Name = "StoreBody", .Dock = DockStyle.Fill, .AutoScroll = True, .Padding = New Padding(0, 2, 0, 2)}
 
         statusLine = New LabelControl() With {.Name = "StoreStatus"}
-        VelratoStoreChrome.ConfigureStatus(statusLine, "StoreStatus", "")
+        SilaStoreChrome.ConfigureStatus(statusLine, "StoreStatus", "")
 
         commandBar = New SilaStoreCommandBar() With {.Name = "StoreCommands"}
         setupButton = New SilaStoreCommand(SilaStoreAction.Setup, False)
@@ -55,48 +55,48 @@ Partial Class VelratoStoreSettingsControl
 
         Dim widths = {32, 32, 32}
         connectionGroup = New GroupControl()
-        VelratoStoreChrome.ConfigureGroup(connectionGroup, "StoreConnectionGroup", "الربط بالمتجر (من صفحة الموصل في لوحة المتجر)", widths)
+        SilaStoreChrome.ConfigureGroup(connectionGroup, "StoreConnectionGroup", "الربط بالمتجر (من صفحة الموصل في لوحة المتجر)", widths)
         Dim connectionGrid = New TableLayoutPanel()
-        VelratoStoreChrome.ConfigurePairs(connectionGrid, "StoreConnectionGrid", 2, 165, widths)
+        SilaStoreChrome.ConfigurePairs(connectionGrid, "StoreConnectionGrid", 2, 165, widths)
         endpoint = New TextEdit()
-        VelratoStoreChrome.ConfigureText(endpoint, "StoreEndpoint", "mystore.shop.example", True, False)
+        SilaStoreChrome.ConfigureText(endpoint, "StoreEndpoint", "mystore.shop.example", True, False)
         endpoint.ToolTip = "اكتب نطاق متجرك فقط، ويكمل سيلا رابط الاستقبال وحده عند مغادرة الخانة. ويمكن لصق صفحة الموصل كلها هنا فتتوزع القيم الثلاث."
-        VelratoStoreChrome.PlaceField(connectionGrid, "نطاق المتجر :", endpoint, 0, 0, 2)
+        SilaStoreChrome.PlaceField(connectionGrid, "نطاق المتجر :", endpoint, 0, 0, 2)
         key = New TextEdit()
-        VelratoStoreChrome.ConfigureText(key, "StoreKeyId", "Key ID", True, False)
-        VelratoStoreChrome.PlaceField(connectionGrid, "معرف الموصل :", key, 0, 1, 1)
+        SilaStoreChrome.ConfigureText(key, "StoreKeyId", "Key ID", True, False)
+        SilaStoreChrome.PlaceField(connectionGrid, "معرف الموصل :", key, 0, 1, 1)
         secret = New TextEdit()
-        VelratoStoreChrome.ConfigureText(secret, "StoreSecret", "اتركه فارغًا للإبقاء على المفتاح المحفوظ", True, False)
+        SilaStoreChrome.ConfigureText(secret, "StoreSecret", "اتركه فارغًا للإبقاء على المفتاح المحفوظ", True, False)
         secret.Properties.UseSystemPasswordChar = True
         secret.ToolTip = "يُحفظ مشفرًا على هذا الجهاز؛ الإرسال يعمل من خدمات سيلا على الجهاز الرئيسي فقط."
-        VelratoStoreChrome.PlaceField(connectionGrid, "مفتاح التوقيع :", secret, 1, 1, 1)
+        SilaStoreChrome.PlaceField(connectionGrid, "مفتاح التوقيع :", secret, 1, 1, 1)
         integrationEnabled = New ToggleSwitch()
-        VelratoStoreChrome.PlaceToggle(connectionGrid, integrationEnabled, "StoreEnabled", "تفعيل التكامل مع المتجر", 0, 2)
+        SilaStoreChrome.PlaceToggle(connectionGrid, integrationEnabled, "StoreEnabled", "تفعيل التكامل مع المتجر", 0, 2)
         allowLocal = New ToggleSwitch()
-        VelratoStoreChrome.PlaceToggle(connectionGrid, allowLocal, "StoreAllowLocalHttp", "متجر تجريبي على هذا الجهاز (http محلي فقط)", 1, 2)
+        SilaStoreChrome.PlaceToggle(connectionGrid, allowLocal, "StoreAllowLocalHttp", "متجر تجريبي على هذا الجهاز (http محلي فقط)", 1, 2)
         connectionGroup.Controls.Add(connectionGrid)
 
         Dim pairWidths = {32, 32, 32, 32}
         salesGroup = New GroupControl()
-        VelratoStoreChrome.ConfigureGroup(salesGroup, "StoreSalesGroup", "الدفاتر والمخزن والحساب والأسعار الافتراضية", pairWidths)
+        SilaStoreChrome.ConfigureGroup(salesGroup, "StoreSalesGroup", "الدفاتر والمخزن والحساب والأسعار الافتراضية", pairWidths)
         Dim salesGrid = New TableLayoutPanel()
-        VelratoStoreChrome.ConfigurePairs(salesGrid, "StoreSalesGrid", 2, 165, pairWidths)
+        SilaStoreChrome.ConfigurePairs(salesGrid, "StoreSalesGrid", 2, 165, pairWidths)
         store = New SilaStoreChoice() With {.Name = "StoreWarehouse"}
-        VelratoStoreChrome.PlaceField(salesGrid, "مخزن المتجر :", store, 0, 0, 1)
+        SilaStoreChrome.PlaceField(salesGrid, "مخزن المتجر :", store, 0, 0, 1)
         sales = New SilaStoreChoice() With {.Name = "StoreSalesBook"}
-        VelratoStoreChrome.PlaceField(salesGrid, "دفتر المبيعات :", sales, 1, 0, 1)
+        SilaStoreChrome.PlaceField(salesGrid, "دفتر المبيعات :", sales, 1, 0, 1)
         preliminary = New SilaStoreChoice() With {.Name = "StorePreliminaryBook"}
-        VelratoStoreChrome.PlaceField(salesGrid, "دفتر المبدئيات :", preliminary, 0, 1, 1)
+        SilaStoreChrome.PlaceField(salesGrid, "دفتر المبدئيات :", preliminary, 0, 1, 1)
         account = New VelratoStoreLookup() With {.Name = "StoreGuestAccount"}
-        VelratoStoreChrome.PlaceField(salesGrid, "حساب ضيف المتجر :", account, 1, 1, 1)
+        SilaStoreChrome.PlaceField(salesGrid, "حساب ضيف المتجر :", account, 1, 1, 1)
         guest = New SilaStorePriceChoice(False) With {.Name = "StoreGuestPrice"}
-        VelratoStoreChrome.PlaceField(salesGrid, "سعر الضيف الافتراضي :", guest, 0, 2, 1)
+        SilaStoreChrome.PlaceField(salesGrid, "سعر الضيف الافتراضي :", guest, 0, 2, 1)
         member = New SilaStorePriceChoice(False) With {.Name = "StoreMemberPrice"}
-        VelratoStoreChrome.PlaceField(salesGrid, "سعر المسجل الافتراضي :", member, 1, 2, 1)
+        SilaStoreChrome.PlaceField(salesGrid, "سعر المسجل الافتراضي :", member, 1, 2, 1)
         shipping = New VelratoStoreLookup() With {.Name = "StoreShippingItem", .IsItem = True}
-        VelratoStoreChrome.PlaceField(salesGrid, "صنف رسوم الشحن :", shipping, 0, 3, 1)
+        SilaStoreChrome.PlaceField(salesGrid, "صنف رسوم الشحن :", shipping, 0, 3, 1)
         bootstrap = New ToggleSwitch()
-        VelratoStoreChrome.PlaceToggle(salesGrid, bootstrap, "StoreBootstrap", "تمت مطابقة الأصناف المنشورة مع المتجر", 1, 3)
+        SilaStoreChrome.PlaceToggle(salesGrid, bootstrap, "StoreBootstrap", "تمت مطابقة الأصناف المنشورة مع المتجر", 1, 3)
         salesGroup.Controls.Add(salesGrid)
 
         body.Controls.Add(salesGroup)

@@ -26,47 +26,47 @@ Public Class VelratoStoreSettingsControl
         ' The availability check runs before any handler is attached.
         VelratoStoreAvailability.RequireAvailable()
         repo = repository
-        AddHandler Load, Sub() VelratoStoreDesktop.TryAction(AddressOf Build)
-        AddHandler saveButton.Click, Sub() VelratoStoreDesktop.TryAction(AddressOf SaveSettings)
-        AddHandler setupButton.Click, Sub() VelratoStoreDesktop.TryAction(Sub()
+        AddHandler Load, Sub() SilaStoreDesktop.TryAction(AddressOf Build)
+        AddHandler saveButton.Click, Sub() SilaStoreDesktop.TryAction(AddressOf SaveSettings)
+        AddHandler setupButton.Click, Sub() SilaStoreDesktop.TryAction(Sub()
                                                                            FrmStoreSetupWizard.Run(FindForm(), repo)
                                                                            ' Build runs again after the wizard, health, or
                                                                            ' upgrade so visibility and values reflect the new
                                                                            ' state.
                                                                            Build()
                                                                        End Sub)
-        AddHandler healthButton.Click, Sub() VelratoStoreDesktop.TryAction(Sub()
+        AddHandler healthButton.Click, Sub() SilaStoreDesktop.TryAction(Sub()
                                                                             FrmStoreHealth.Run(FindForm(), repo, 0)
                                                                             Build()
                                                                         End Sub)
-        AddHandler ordersButton.Click, Sub() VelratoStoreDesktop.TryAction(Sub() VelratoStoreDesktop.Orders(FindForm(), repo))
-        AddHandler bulkButton.Click, Sub() VelratoStoreDesktop.TryAction(Sub() VelratoStoreDesktop.Bulk(FindForm(), repo))
+        AddHandler ordersButton.Click, Sub() SilaStoreDesktop.TryAction(Sub() SilaStoreDesktop.Orders(FindForm(), repo))
+        AddHandler bulkButton.Click, Sub() SilaStoreDesktop.TryAction(Sub() SilaStoreDesktop.Bulk(FindForm(), repo))
         ' (0, Height) is the button's bottom-left corner, so the menu opens just below it.
         AddHandler moreButton.Click, Sub() moreMenu.ShowPopup(moreButton.PointToScreen(New Point(0, moreButton.Height)))
-        AddHandler policiesItem.ItemClick, Sub() VelratoStoreDesktop.TryAction(Sub() VelratoStoreDesktop.Policies(FindForm(), repo, 0))
-        AddHandler sqlAccountItem.ItemClick, Sub() VelratoStoreDesktop.TryAction(Sub() FrmStoreHealth.Run(FindForm(), repo, 1))
-        AddHandler logItem.ItemClick, Sub() VelratoStoreDesktop.TryAction(Sub() FrmStoreHealth.Run(FindForm(), repo, 2))
-        AddHandler retryItem.ItemClick, Sub() VelratoStoreDesktop.TryAction(Sub()
+        AddHandler policiesItem.ItemClick, Sub() SilaStoreDesktop.TryAction(Sub() SilaStoreDesktop.Policies(FindForm(), repo, 0))
+        AddHandler sqlAccountItem.ItemClick, Sub() SilaStoreDesktop.TryAction(Sub() FrmStoreHealth.Run(FindForm(), repo, 1))
+        AddHandler logItem.ItemClick, Sub() SilaStoreDesktop.TryAction(Sub() FrmStoreHealth.Run(FindForm(), repo, 2))
+        AddHandler retryItem.ItemClick, Sub() SilaStoreDesktop.TryAction(Sub()
                                                                               repo.RetryAndSync(False)
                                                                               XtraMessageBox.Show(Me, "أعيدت المهام المتعثرة إلى قائمة الانتظار.", "المتجر")
                                                                           End Sub)
-        AddHandler syncItem.ItemClick, Sub() VelratoStoreDesktop.TryAction(Sub()
+        AddHandler syncItem.ItemClick, Sub() SilaStoreDesktop.TryAction(Sub()
                                                                             repo.RetryAndSync(True)
                                                                             XtraMessageBox.Show(Me, "أضيفت مزامنة الكتالوج إلى قائمة الانتظار.", "المتجر")
                                                                         End Sub)
-        AddHandler importItem.ItemClick, Sub() VelratoStoreDesktop.TryAction(Sub()
+        AddHandler importItem.ItemClick, Sub() SilaStoreDesktop.TryAction(Sub()
                                                                               Using dialog = New OpenFileDialog With {.Filter = "CSV|*.csv"}
                                                                                   If dialog.ShowDialog(FindForm()) <> DialogResult.OK Then Return
                                                                                   repo.ImportPublication(dialog.FileName)
                                                                                   XtraMessageBox.Show(Me, "تم استيراد إعدادات النشر.", "المتجر")
                                                                               End Using
                                                                           End Sub)
-        AddHandler upgradeItem.ItemClick, Sub() VelratoStoreDesktop.TryAction(Sub()
+        AddHandler upgradeItem.ItemClick, Sub() SilaStoreDesktop.TryAction(Sub()
                                                                                repo.Install()
                                                                                XtraMessageBox.Show(Me, "مخطط التكامل محدث.", "المتجر")
                                                                                Build()
                                                                            End Sub)
-        AddHandler helpItem.ItemClick, Sub() VelratoStoreDesktop.TryAction(Sub() VelratoStoreDesktop.QuickStart(FindForm()))
+        AddHandler helpItem.ItemClick, Sub() SilaStoreDesktop.TryAction(Sub() SilaStoreDesktop.QuickStart(FindForm()))
         AddHandler endpoint.Leave, Sub() TidyConnection(0)
         AddHandler key.Leave, Sub() TidyConnection(1)
         AddHandler secret.Leave, Sub() TidyConnection(2)
@@ -130,8 +130,8 @@ Public Class VelratoStoreSettingsControl
         sales.EditValue = If(IsDBNull(settings("SalesSheetID")), Nothing, settings("SalesSheetID"))
         shipping.Bind(repo, VelratoStoreRepository.Column(Of Long)(settings, "ShippingItemID", 0))
         guest.SelectedIndex = settings("GuestPrice") : member.SelectedIndex = settings("MemberPrice")
-        setupButton.Text = If(VelratoStoreDiagnostics.IsSetupComplete(repo), "إعادة التهيئة", "تهيئة المتجر")
-        statusLine.Text = VelratoStoreDiagnostics.Summary(repo)
+        setupButton.Text = If(SilaStoreDiagnostics.IsSetupComplete(repo), "إعادة التهيئة", "تهيئة المتجر")
+        statusLine.Text = SilaStoreDiagnostics.Summary(repo)
     End Sub
 
     Private Sub SaveSettings()
@@ -144,7 +144,7 @@ Public Class VelratoStoreSettingsControl
         ' A blank secret means keep the stored one. Otherwise it must be at least 32
         ' characters after trimming, so 31 characters plus spaces is rejected.
         If secret.Text <> "" AndAlso (String.IsNullOrWhiteSpace(secret.Text) OrElse secret.Text.Trim().Length < 32) Then Throw New InvalidOperationException("مفتاح التوقيع غير صالح")
-        repo.SaveBooks(VelratoStoreDesktop.Selected(store), VelratoStoreDesktop.Selected(preliminary), VelratoStoreDesktop.Selected(sales),
+        repo.SaveBooks(SilaStoreDesktop.Selected(store), SilaStoreDesktop.Selected(preliminary), SilaStoreDesktop.Selected(sales),
                        account.SelectedID, guest.SelectedIndex, member.SelectedIndex, shipping.SelectedID)
         Dim endpoint = VelratoStoreProtocol.NormalizeEndpoint(Me.endpoint.Text)
         ' Connection is rewritten only on a real change. A blank key field leaves keyId at its
@@ -156,7 +156,7 @@ Public Class VelratoStoreSettingsControl
             Using connection = repo.Open() : repo.Demand(connection, Nothing, "ChStoreSettings") : End Using
             ' The secret is filed under the typed key or, if the key box is blank, under the
             ' key loaded by Build.
-            VelratoStoreSecrets.Save(repo.ConnectionString, If(keyId = Nothing, loadedKey, keyId), secret.Text.Trim())
+            SilaStoreSecrets.Save(repo.ConnectionString, If(keyId = Nothing, loadedKey, keyId), secret.Text.Trim())
             repo.Log("info", "settings", "secret_saved", "حُفظ مفتاح التوقيع على هذا الجهاز", Nothing)
         End If
         ' Bootstrap and Enabled are written only when toggled, and after the books, connection

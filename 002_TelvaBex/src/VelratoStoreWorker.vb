@@ -111,7 +111,7 @@ Public NotInheritable Class VelratoStoreWorker
         Dim repo As New VelratoStoreRepository(connection, 0L, Nothing), machine = Guid.NewGuid()
         Using c = repo.Open()
             If Not VelratoStoreRepository.Ready(c) Then LastState = "لم تتم تهيئة تكامل المتجر لهذه الشركة" : Exit Function
-            Dim v2 = VelratoStoreRepository.HasV2(c, Nothing), settings = VelratoStoreRepository.Table(c, Nothing, "SELECT * FROM velrato_store.Settings WHERE Id=1").Rows(0), connector = CType(settings("ConnectorID"), Guid), hasSecret = If(VelratoStoreSecrets.Exists(connection, connector), 1, 0)
+            Dim v2 = VelratoStoreRepository.HasV2(c, Nothing), settings = VelratoStoreRepository.Table(c, Nothing, "SELECT * FROM velrato_store.Settings WHERE Id=1").Rows(0), connector = CType(settings("ConnectorID"), Guid), hasSecret = If(SilaStoreSecrets.Exists(connection, connector), 1, 0)
             If Not CBool(settings("Enabled")) OrElse Not CBool(settings("BootstrapConfirmed")) Then Heartbeat(c, v2, hasSecret) : SetState(c, "التكامل معطل أو مطابقة الأصناف غير مؤكدة", "info") : Exit Function
             ' The lease is taken only when it is free or expired, and it lasts 2 minutes.
             Using acquire = VelratoStoreRepository.Cmd(c, Nothing, "UPDATE velrato_store.WorkerLease SET Token=@t,UntilUtc=DATEADD(minute,2,SYSUTCDATETIME()) WHERE Id=1 AND (UntilUtc IS NULL OR UntilUtc<SYSUTCDATETIME())", "@t", machine)
@@ -129,12 +129,12 @@ Public NotInheritable Class VelratoStoreWorker
                     VelratoStoreRepository.Exec(c, tx, "UPDATE velrato_store.Settings SET LastReconcileUtc=SYSUTCDATETIME() WHERE Id=1 AND (LastReconcileUtc IS NULL OR LastReconcileUtc<DATEADD(hour,-6,SYSUTCDATETIME())); IF @@ROWCOUNT=1 INSERT velrato_store.Change(Kind) VALUES('all');")
                     tx.Commit()
                 End Using
-                VelratoStoreOrderNotifications.Sync(connection, 0L)
+                SilaStoreOrderNotifications.Sync(connection, 0L)
                 ' At most 10 orders are processed per cycle, and the lease is renewed before each
                 ' one.
                 For i = 1 To 10
                     Renew(c, machine, token)
-                    If Not VelratoStoreOrders.ProcessNext(repo) Then Exit For
+                    If Not SilaStoreOrders.ProcessNext(repo) Then Exit For
                 Next
                 ' Events are still materialized while sending is paused. Only delivery stops.
                 Renew(c, machine, token) : Materialize(c, token)
@@ -142,7 +142,7 @@ Public NotInheritable Class VelratoStoreWorker
                 If Not IsDBNull(settings("PausedCode")) Then Heartbeat(c, v2, hasSecret) : SetState(c, "الإرسال متوقف: " & CStr(settings("PausedCode")), "warn") : Exit Function
                 Dim secret As String
                 Try
-                    secret = VelratoStoreSecrets.Read(connection, connector)
+                    secret = SilaStoreSecrets.Read(connection, connector)
                 Catch ex As Exception
                     Heartbeat(c, v2, 0) : SetState(c, "أدخل مفتاح الموصل على الجهاز الرئيسي", "warn") : Exit Function
                 End Try

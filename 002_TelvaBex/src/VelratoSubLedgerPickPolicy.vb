@@ -52,11 +52,11 @@ Public NotInheritable Class VelratoSubLedgerPickPolicy
         ' party lookup. Then the whole catalogue is offered under the group mode alone.
         ' Example: ids {5,9} with only 5 registered gives False.
         scope.IsPartyLookup = referencedIds.Count > 0 AndAlso referencedIds.All(Function(id) controls.Any(Function(c) c.TreeID = id))
-        Dim effectiveGroupMode = VelratoSubLedgerSettings.NormalizeMode(groupMode)
+        Dim effectiveGroupMode = SilaSubLedgerSettings.NormalizeMode(groupMode)
         ' A party lookup takes the larger of the two normalized modes. Example: company 2 and
         ' group 1 gives 2. Otherwise the company mode is ignored.
         scope.Mode = If(scope.IsPartyLookup,
-                        Math.Max(VelratoSubLedgerSettings.NormalizeMode(companyMode), effectiveGroupMode),
+                        Math.Max(SilaSubLedgerSettings.NormalizeMode(companyMode), effectiveGroupMode),
                         effectiveGroupMode)
         ' A zero mode returns before AddPermitted, so the scope has no controls and
         ' DeniedTypes stays empty.
@@ -112,14 +112,14 @@ Public NotInheritable Class VelratoSubLedgerPickPolicy
             Return scope
         End If
 
-        Dim effectiveGroupMode = VelratoSubLedgerSettings.NormalizeMode(groupMode)
+        Dim effectiveGroupMode = SilaSubLedgerSettings.NormalizeMode(groupMode)
 
         Dim relevantControls As IEnumerable(Of SilaSubLedgerControl) = controls
         If role = VelratoSubLedgerPickRole.Party Then
             ' A Party role is always a party lookup, even when no referenced id is registered.
             ' In that case relevantControls is empty and only implicit controls are offered.
             scope.IsPartyLookup = True
-            scope.Mode = Math.Max(VelratoSubLedgerSettings.NormalizeMode(companyMode), effectiveGroupMode)
+            scope.Mode = Math.Max(SilaSubLedgerSettings.NormalizeMode(companyMode), effectiveGroupMode)
             If referencedIds.Count > 0 Then
                 relevantControls = controls.Where(Function(c) referencedIds.Contains(c.TreeID))
             End If
@@ -131,7 +131,7 @@ Public NotInheritable Class VelratoSubLedgerPickPolicy
 
         ' This ordering decides which control FirstOrDefault picks as the default for a hinted
         ' party type.
-        AddPermitted(scope, relevantControls.OrderBy(Function(c) VelratoSubLedgerControlService.PartyTypeOrder(c.PartyType)).ThenBy(Function(c) c.SortOrder).ThenBy(Function(c) c.TreeNum), canPick)
+        AddPermitted(scope, relevantControls.OrderBy(Function(c) SilaSubLedgerControlService.PartyTypeOrder(c.PartyType)).ThenBy(Function(c) c.SortOrder).ThenBy(Function(c) c.TreeNum), canPick)
         ' Implicit controls are appended after the permitted ones without going through
         ' IsPartyTypeAvailable or canPick.
         For Each implicitControl In eligibleImplicitControls
@@ -140,7 +140,7 @@ Public NotInheritable Class VelratoSubLedgerPickPolicy
         Next
 
         If role = VelratoSubLedgerPickRole.Party Then
-            Dim partyType = VelratoSubLedgerControlService.NormalizePartyType(typeHint)
+            Dim partyType = SilaSubLedgerControlService.NormalizePartyType(typeHint)
             If referencedIds.Count > 0 Then
                 ' The count includes implicit controls, so a referenced account gets a default
                 ' only when exactly one entry is left in total.
@@ -164,12 +164,12 @@ Public NotInheritable Class VelratoSubLedgerPickPolicy
         For Each ctrl As SilaSubLedgerControl In candidates
             ' Unavailable types are skipped silently. They are not listed in DeniedTypes, so
             ' they never trigger the permission notice.
-            If Not VelratoSubLedgerControlService.IsPartyTypeAvailable(ctrl.PartyType) Then Continue For
+            If Not SilaSubLedgerControlService.IsPartyTypeAvailable(ctrl.PartyType) Then Continue For
             ' A null canPick admits every available type.
-            If canPick Is Nothing OrElse canPick(VelratoSubLedgerControlService.PartyTypePermission(ctrl.PartyType)) Then
+            If canPick Is Nothing OrElse canPick(SilaSubLedgerControlService.PartyTypePermission(ctrl.PartyType)) Then
                 scope.Controls.Add(ctrl)
             Else
-                Dim caption = VelratoSubLedgerControlService.PartyTypeCaption(ctrl.PartyType)
+                Dim caption = SilaSubLedgerControlService.PartyTypeCaption(ctrl.PartyType)
                 ' Deduped by caption, so two types that share a caption are listed once.
                 If Not scope.DeniedTypes.Contains(caption) Then
                     scope.DeniedTypes.Add(caption)
@@ -182,8 +182,8 @@ Public NotInheritable Class VelratoSubLedgerPickPolicy
     Public Shared Function CanPickType(ByVal permission As String) As Boolean
         ' The checks run in order: hidden hospital types, then licence, then the per-user
         ' field permission. User number 0 skips only the last check.
-        If VelratoSubLedgerControlService.IsHospitalPermission(permission) _
-           AndAlso Not VelratoSubLedgerControlService.HospitalTypesVisible Then
+        If SilaSubLedgerControlService.IsHospitalPermission(permission) _
+           AndAlso Not SilaSubLedgerControlService.HospitalTypesVisible Then
             Return False
         End If
         If Not VelratoModuleAccessService.PermissionLicenseAllowed(permission, False) Then Return False
@@ -195,7 +195,7 @@ Public NotInheritable Class VelratoSubLedgerPickPolicy
         If VelratoWorkspaceAuthorizationService.CurrentUserNumber = 0 Then Return 0
         ' A missing column or no user row means mode 0, so an older user table still works.
         If TelvaBexModule.UserDr Is Nothing OrElse Not TelvaBexModule.UserDr.Table.Columns.Contains("SubLedgerPickMode") Then Return 0
-        Return VelratoSubLedgerSettings.NormalizeMode(TelvaBexModule.UserDr("SubLedgerPickMode"))
+        Return SilaSubLedgerSettings.NormalizeMode(TelvaBexModule.UserDr("SubLedgerPickMode"))
     End Function
 
     Public Shared Function Resolve(ByVal connectionString As String, ByVal callerConditional As String) As VelratoSubLedgerPickScope
@@ -335,11 +335,11 @@ Public NotInheritable Class VelratoSubLedgerPickPolicy
                                               ByVal typeHint As String,
                                               ByVal callerConditional As String) As ResolveInputs
         Dim inputs As New ResolveInputs()
-        inputs.Settings = VelratoSubLedgerSettings.Load(connectionString)
+        inputs.Settings = SilaSubLedgerSettings.Load(connectionString)
         ' When disabled, Controls and Implicit stay Nothing. Callers check Settings before
         ' touching Controls.
         If Not inputs.Settings.SchemaReady OrElse Not inputs.Settings.Enabled Then Return inputs
-        inputs.Controls = VelratoSubLedgerControlService.LoadControls(connectionString)
+        inputs.Controls = SilaSubLedgerControlService.LoadControls(connectionString)
         ' Auto never loads implicit accounts, which matches DecideFor handing Auto straight to
         ' Decide.
         If role <> VelratoSubLedgerPickRole.Auto Then
@@ -347,7 +347,7 @@ Public NotInheritable Class VelratoSubLedgerPickPolicy
             Dim referencedIds = ReferencedAccountIds(callerConditional).
                 Where(Function(id) Not inputs.Controls.Any(Function(c) c.TreeID = id)).ToList()
             If referencedIds.Count > 0 Then
-                inputs.Implicit = VelratoSubLedgerControlService.LoadAccounts(connectionString, referencedIds, typeHint)
+                inputs.Implicit = SilaSubLedgerControlService.LoadAccounts(connectionString, referencedIds, typeHint)
             End If
         End If
         Return inputs

@@ -11,8 +11,8 @@ Public NotInheritable Class VelratoSupplierPriceListService
     ''' of failing.
     ''' </summary>
     Public Shared Function SchemaReady(connection As SqlConnection, transaction As SqlTransaction) As Boolean
-        Return VelratoOrderWorkflowSql.ToInt(
-            VelratoOrderWorkflowSql.Scalar(connection, transaction, "SELECT CASE WHEN OBJECT_ID(N'dbo.TblSupplierPriceList',N'U') IS NULL THEN 0 ELSE 1 END")) = 1
+        Return SilaOrderWorkflowSql.ToInt(
+            SilaOrderWorkflowSql.Scalar(connection, transaction, "SELECT CASE WHEN OBJECT_ID(N'dbo.TblSupplierPriceList',N'U') IS NULL THEN 0 ELSE 1 END")) = 1
     End Function
 
     Public Shared Function Load(connectionString As String, Optional activeOnly As Boolean = False,
@@ -24,7 +24,7 @@ Public NotInheritable Class VelratoSupplierPriceListService
             ' Only the date part is compared, so both FromDate and ToDate count as valid for the
             ' whole day.
             Dim d As Date = If(onDate, Date.Today).Date
-            Dim dt As DataTable = VelratoOrderWorkflowSql.Query(connection, Nothing,
+            Dim dt As DataTable = SilaOrderWorkflowSql.Query(connection, Nothing,
                 "SELECT p.ID,p.SupplierTreeID,ISNULL(t.TreeName,N'') AS SupplierName," &
                 "p.ItemID,ISNULL(i.ItemName,N'') AS ItemName," &
                 "ISNULL(p.UnitID,0) AS UnitID,COALESCE(u.UnitName,bu.UnitName,N'') AS UnitName," &
@@ -43,7 +43,7 @@ Public NotInheritable Class VelratoSupplierPriceListService
                 " ORDER BY t.TreeName,i.ItemName,p.MinQty", "@today", d)
             dt.Columns.Add("StateCaption", GetType(String))
             For Each r As DataRow In dt.Rows
-                Select Case VelratoOrderWorkflowSql.ToInt(r("State"))
+                Select Case SilaOrderWorkflowSql.ToInt(r("State"))
                     Case 1 : r("StateCaption") = "لم تبدأ"
                     Case 2 : r("StateCaption") = "منتهية"
                     Case Else : r("StateCaption") = "سارية"
@@ -75,7 +75,7 @@ Public NotInheritable Class VelratoSupplierPriceListService
     Public Shared Function ItemUnits(connectionString As String, itemId As Long) As DataTable
         Using connection As New SqlConnection(connectionString)
             connection.Open()
-            Return VelratoOrderWorkflowSql.Query(connection, Nothing,
+            Return SilaOrderWorkflowSql.Query(connection, Nothing,
                 "SELECT UnitID,ISNULL(UnitName,N'') AS UnitName,ISNULL(UnitKmia,1) AS UnitKmia " &
                 "FROM dbo.TblUnity WHERE ItemID=@i " &
                 "ORDER BY CASE WHEN ISNULL(UnitKmia,1)=1 THEN 0 ELSE 1 END,UnitKmia,UnitID", "@i", itemId)
@@ -86,7 +86,7 @@ Public NotInheritable Class VelratoSupplierPriceListService
         Using connection As New SqlConnection(connectionString)
             connection.Open()
             ' Returns an empty string when the item does not exist.
-            Return Convert.ToString(VelratoOrderWorkflowSql.Scalar(connection, Nothing,
+            Return Convert.ToString(SilaOrderWorkflowSql.Scalar(connection, Nothing,
                 "SELECT ISNULL((SELECT TOP(1) ItemName FROM dbo.TblItem WHERE ItemID=@i),N'')",
                 "@i", itemId), CultureInfo.InvariantCulture).Trim
         End Using
@@ -95,7 +95,7 @@ Public NotInheritable Class VelratoSupplierPriceListService
     Public Shared Function Currencies(connectionString As String) As DataTable
         Using connection As New SqlConnection(connectionString)
             connection.Open()
-            Return VelratoOrderWorkflowSql.Query(connection, Nothing,
+            Return SilaOrderWorkflowSql.Query(connection, Nothing,
                 "SELECT CurrID,ISNULL(CurrName,N'') AS CurrName FROM dbo.TblCurrency WHERE ISNULL(Del,0)=0 ORDER BY CurrID")
         End Using
     End Function
@@ -125,7 +125,7 @@ Public NotInheritable Class VelratoSupplierPriceListService
             End If
             Using transaction = connection.BeginTransaction(IsolationLevel.ReadCommitted)
                 ' اتفاقية واحدة لكل (مورد + صنف + وحدة + حد أدنى + فترة) بدل تراكم سجلات متطابقة.
-                Dim dup As Long = VelratoOrderWorkflowSql.ToLong(VelratoOrderWorkflowSql.Scalar(
+                Dim dup As Long = SilaOrderWorkflowSql.ToLong(SilaOrderWorkflowSql.Scalar(
                     connection, transaction,
                     "SELECT TOP(1) ID FROM dbo.TblSupplierPriceList WITH(UPDLOCK,HOLDLOCK) " &
                     "WHERE Del=0 AND ID<>@id AND SupplierTreeID=@s AND ItemID=@i " &
@@ -153,12 +153,12 @@ Public NotInheritable Class VelratoSupplierPriceListService
                 ' An ID of 0 or less inserts and returns the new identity. Otherwise the row is
                 ' updated.
                 If id <= 0 Then
-                    id = VelratoOrderWorkflowSql.ToLong(VelratoOrderWorkflowSql.Scalar(connection, transaction,
+                    id = SilaOrderWorkflowSql.ToLong(SilaOrderWorkflowSql.Scalar(connection, transaction,
                         "INSERT dbo.TblSupplierPriceList(ItemID,UnitID,SupplierTreeID,Price,CurrID,MinQty," &
                         "FromDate,ToDate,Note,SaveUser,SaveDate,SaveTime,Del) " &
                         "VALUES(@i,@u,@s,@p,@c,@q,@from,@to,@n,@actor,@d,@t,0); " &
                         "SELECT CONVERT(bigint,SCOPE_IDENTITY());", p))
-                ElseIf VelratoOrderWorkflowSql.Execute(connection, transaction,
+                ElseIf SilaOrderWorkflowSql.Execute(connection, transaction,
                     "UPDATE dbo.TblSupplierPriceList SET ItemID=@i,UnitID=@u,SupplierTreeID=@s,Price=@p," &
                     "CurrID=@c,MinQty=@q,FromDate=@from,ToDate=@to,Note=@n,EditUser=@actor,EditDate=@d,EditTime=@t " &
                     "WHERE ID=@id AND Del=0", p) <> 1 Then
@@ -178,7 +178,7 @@ Public NotInheritable Class VelratoSupplierPriceListService
             Dim nowDate As DateTime = DateTime.Now
             ' Soft delete. The Del=0 guard makes repeating it on an already deleted or missing ID
             ' a no-op.
-            VelratoOrderWorkflowSql.Execute(connection, Nothing,
+            SilaOrderWorkflowSql.Execute(connection, Nothing,
                 "UPDATE dbo.TblSupplierPriceList SET Del=1,DeleteUser=@actor,DeleteDate=@d,DeleteTime=@t " &
                 "WHERE ID=@id AND Del=0", "@actor", actor, "@d", nowDate.Date, "@t", nowDate.TimeOfDay, "@id", id)
         End Using
@@ -203,7 +203,7 @@ Public NotInheritable Class VelratoSupplierPriceListService
         ' Price is stored per agreement unit. The query returns that unit's factor (missing or
         ' zero means 1) and flags rows whose currency is empty, zero or the program's base
         ' currency.
-        Dim rows As DataTable = VelratoOrderWorkflowSql.Query(connection, transaction,
+        Dim rows As DataTable = SilaOrderWorkflowSql.Query(connection, transaction,
             "DECLARE @base bigint=(SELECT TOP(1) CONVERT(bigint,ISNULL(CurrID,0)) " &
             "FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber);" &
             "SELECT p.Price,p.MinQty,CONVERT(decimal(18,6),ISNULL(NULLIF(u.UnitKmia,0),1)) AS UnitFactor," &
@@ -217,23 +217,23 @@ Public NotInheritable Class VelratoSupplierPriceListService
         Dim result As Decimal? = Nothing
         Dim bestQty As Decimal = Decimal.MinusOne
         For Each r As DataRow In rows.Rows
-            Dim convFactor As Decimal = VelratoOrderWorkflowSql.ToDec(r("UnitFactor"))
+            Dim convFactor As Decimal = SilaOrderWorkflowSql.ToDec(r("UnitFactor"))
             If convFactor <= 0 Then convFactor = Decimal.One
             ' baseQty is in base units, so this is the quantity in the agreement's unit. For
             ' example, 24 base units with factor 12 gives 2, which is then checked against MinQty.
             Dim itemQty As Decimal = baseQty / convFactor
             ' شريحة واحدة عند استواء القيم: نأخذ الأعلى وإن تساوى الحد فالأقل سعرًا.
-            Dim minQty As Decimal = VelratoOrderWorkflowSql.ToDec(r("MinQty"))
+            Dim minQty As Decimal = SilaOrderWorkflowSql.ToDec(r("MinQty"))
             If minQty <= itemQty Then
                 ' Per base unit, then scaled to the line's unit. For example, 60 per dozen becomes
                 ' 5 per piece, and with a line factor of 6 that is 30.
-                Dim unit As Decimal = VelratoOrderWorkflowSql.ToDec(r("Price")) / convFactor
+                Dim unit As Decimal = SilaOrderWorkflowSql.ToDec(r("Price")) / convFactor
                 Dim inDoc As Decimal
                 ' A documentCurrId of 0 never matches here, so such agreements are priced through
                 ' the base-currency branch instead.
-                If VelratoOrderWorkflowSql.ToLong(r("CurrID")) = documentCurrId AndAlso documentCurrId > 0 Then
+                If SilaOrderWorkflowSql.ToLong(r("CurrID")) = documentCurrId AndAlso documentCurrId > 0 Then
                     inDoc = unit * factor
-                ElseIf VelratoOrderWorkflowSql.ToInt(r("InBase")) = 1 Then
+                ElseIf SilaOrderWorkflowSql.ToInt(r("InBase")) = 1 Then
                     ' Base-currency prices are divided by the document rate. For example, 30 at a
                     ' rate of 2 gives 15.
                     inDoc = unit * factor / docRate

@@ -90,7 +90,7 @@ Public NotInheritable Class VelratoTreeImportProfile
         ' later ones only warn.
         Dim seen As New Dictionary(Of String, Integer)(StringComparer.Ordinal)
         For Each row As SilaImportRow In rows
-            Dim key As String = VelratoImportTextNormalizer.KeyOf(row.GetText("TreeName"))
+            Dim key As String = SilaImportTextNormalizer.KeyOf(row.GetText("TreeName"))
             ' Rows with an empty name take no part in the duplicate check.
             If key = "" Then Continue For
             Dim first As Integer
@@ -103,8 +103,8 @@ Public NotInheritable Class VelratoTreeImportProfile
     End Sub
 
     Public Overrides Function SniffColumns(ByVal cells As IList(Of String())) As IDictionary(Of Integer, String)
-        Dim roles As New VelratoImportColumnSniffer.Roles() With {.AccountField = "TreeNum", .TextField = "TreeName"}
-        Return VelratoImportColumnSniffer.Sniff(cells, roles)
+        Dim roles As New SilaImportColumnSniffer.Roles() With {.AccountField = "TreeNum", .TextField = "TreeName"}
+        Return SilaImportColumnSniffer.Sniff(cells, roles)
     End Function
 
     Public Overrides Function ResolveLookups(ByVal rows As IList(Of SilaImportRow), ByVal context As VelratoImportHostContext) _
@@ -155,7 +155,7 @@ Public NotInheritable Class VelratoTreeImportProfile
                 ' The check runs only when the host supplies CanCreateAccountType. A Nothing
                 ' delegate skips it.
                 If lookup.IsControl(parentId, groupParty) AndAlso context.CanCreateAccountType IsNot Nothing _
-                        AndAlso Not context.CanCreateAccountType.Invoke(VelratoSubLedgerControlService.PartyTypePermission(groupParty)) Then
+                        AndAlso Not context.CanCreateAccountType.Invoke(SilaSubLedgerControlService.PartyTypePermission(groupParty)) Then
                     row.AddError(If(row.HasValue("ParentAccount"), "ParentAccount", ""),
                                  "لا تملك صلاحية إضافة حسابات تحليلية تحت هذا الحساب الإجمالي.")
                 End If
@@ -167,7 +167,7 @@ Public NotInheritable Class VelratoTreeImportProfile
                 End If
                 ' A sibling with the same normalized name only warns and does not block the
                 ' save.
-                If row.HasValue("TreeName") AndAlso names.Contains(VelratoImportTextNormalizer.KeyOf(row.GetText("TreeName"))) Then
+                If row.HasValue("TreeName") AndAlso names.Contains(SilaImportTextNormalizer.KeyOf(row.GetText("TreeName"))) Then
                     row.AddWarning("TreeName", "يوجد حساب بنفس الاسم تحت نفس الحساب الأب.")
                 End If
 
@@ -224,7 +224,7 @@ Public NotInheritable Class VelratoTreeImportProfile
         ' Rows with errors are left out silently instead of failing the batch. Warning rows
         ' are saved.
         Dim candidates As List(Of SilaImportRow) = request.Rows _
-            .Where(Function(r) r.Status = VelratoImportRowStatus.Valid OrElse r.Status = VelratoImportRowStatus.Warning).ToList()
+            .Where(Function(r) r.Status = SilaImportRowStatus.Valid OrElse r.Status = SilaImportRowStatus.Warning).ToList()
         Dim result As New SilaImportSaveResult()
 
         Using connection As New SqlConnection(context.ConnectionString)
@@ -308,8 +308,8 @@ Public NotInheritable Class VelratoTreeImportProfile
                                                                 current.GetText("TreeName"), treeType, context.SysCurrID,
                                                                 context.SaveUser, current, costCenterId)
 
-                        result.RowResults.Add(New VelratoImportRowResult() With {
-                            .ClientKey = current.ClientKey, .Status = VelratoImportRowStatus.Saved,
+                        result.RowResults.Add(New SilaImportRowResult() With {
+                            .ClientKey = current.ClientKey, .Status = SilaImportRowStatus.Saved,
                             .EntityID = treeId, .Message = "رقم الحساب " + number.TreeNum
                         })
                     Next
@@ -332,8 +332,8 @@ Public NotInheritable Class VelratoTreeImportProfile
                         If(current Is Nothing, "", "صف " + current.RowNo.ToString(CultureInfo.InvariantCulture) + ": ") +
                         ex.Message + " — لم يحفظ أي حساب.")
                     If current IsNot Nothing Then
-                        failure.RowResults.Add(New VelratoImportRowResult() With {
-                            .ClientKey = current.ClientKey, .Status = VelratoImportRowStatus.Failed, .Message = ex.Message
+                        failure.RowResults.Add(New SilaImportRowResult() With {
+                            .ClientKey = current.ClientKey, .Status = SilaImportRowStatus.Failed, .Message = ex.Message
                         })
                     End If
                     Return failure
@@ -520,7 +520,7 @@ Public NotInheritable Class VelratoTreeImportProfile
             command.Parameters.Add("@ParentID", SqlDbType.BigInt).Value = parentID
             Using reader As SqlDataReader = command.ExecuteReader()
                 While reader.Read()
-                    If Not reader.IsDBNull(0) Then result.Add(VelratoImportTextNormalizer.KeyOf(reader.GetString(0)))
+                    If Not reader.IsDBNull(0) Then result.Add(SilaImportTextNormalizer.KeyOf(reader.GetString(0)))
                 End While
             End Using
         End Using
@@ -547,7 +547,7 @@ Public NotInheritable Class VelratoTreeImportProfile
         ' to that ID, not to a name.
         If VelratoImportValueParser.TryParseInteger(text, number) AndAlso costCenters.Any(Function(c) c.Item1 = number) Then Return number
         Dim byName As List(Of Tuple(Of Long, String)) = costCenters.Where(Function(c) String.Equals(
-            VelratoImportTextNormalizer.Clean(c.Item2), text, StringComparison.CurrentCultureIgnoreCase)).ToList()
+            SilaImportTextNormalizer.Clean(c.Item2), text, StringComparison.CurrentCultureIgnoreCase)).ToList()
         ' A name match counts only if it is unique. None or several give 0.
         Return If(byName.Count = 1, byName(0).Item1, 0)
     End Function

@@ -354,7 +354,7 @@ Friend NotInheritable Class VelratoVoucherLineReceiptPrint
         ' The scoped balance is shown only when not hidden, complete and current. Otherwise the
         ' fallback amount is used. With neither, the balance fields are hidden.
         Dim availableBalance = Not hideBalance AndAlso balance IsNot Nothing AndAlso
-             balance.IsComplete AndAlso VelratoScopedAccountBalance.IsCurrent(balance)
+             balance.IsComplete AndAlso SilaScopedAccountBalance.IsCurrent(balance)
         If hideBalance OrElse (Not availableBalance AndAlso Not fallbackAmount.HasValue) Then
             VelratoCustomerPrintFields.HideUnavailableBalance(report)
             Return
@@ -366,7 +366,7 @@ Friend NotInheritable Class VelratoVoucherLineReceiptPrint
                       "الرصيد عليكـم عند طباعة الإيصال : [ ",
                       "الرصيد لـكـم عند طباعة الإيصال : [ ") & amount.ToString("n3") & " ] " & currencyName
         ' The branch-name prefix applies only to the scoped balance, never to the fallback.
-        Dim prefix = If(availableBalance, VelratoScopedAccountBalance.PrintBranchName(balance), "")
+        Dim prefix = If(availableBalance, SilaScopedAccountBalance.PrintBranchName(balance), "")
         If prefix <> "" Then prefix &= " — "
         report.Parameters("LblTreeMelsavel").Value = prefix & text
         Dim label = TryCast(report.FindControl("XrLblTreeMelsavel", True), DevExpress.XtraReports.UI.XRLabel)
@@ -547,7 +547,7 @@ Friend NotInheritable Class VelratoVoucherLineReceiptPrint
                                           (ProgDr IsNot Nothing AndAlso CDec(OBJ.ToDec(ProgDr("HideTreeMelsavel"), Nothing)) = 1)
             Dim balanceCurrencyId = voucherCurrencyId
             If balanceCurrencyId <= 0 Then balanceCurrencyId = sysCurrencyId
-            Dim balance = Await VelratoScopedAccountBalance.ReadCurrentAsync(snapshotCs, snap.LineTree,
+            Dim balance = Await SilaScopedAccountBalance.ReadCurrentAsync(snapshotCs, snap.LineTree,
                                                                           balanceCurrencyId, sysCurrencyId)
             Dim balanceCurrency = Convert.ToString(table.Rows(0)("__VelratoBalanceCurrencyName"),
                                                    Globalization.CultureInfo.InvariantCulture)
@@ -557,12 +557,12 @@ Friend NotInheritable Class VelratoVoucherLineReceiptPrint
             ' failure is logged and leaves the fallback empty, so the balance is hidden rather
             ' than the print failing.
             If Not hideTreeBalance AndAlso snap.LineTree > 0 AndAlso
-               Not VelratoDocumentClassification.IsRestrictedSession() AndAlso
+               Not SilaDocumentClassification.IsRestrictedSession() AndAlso
                (balance Is Nothing OrElse Not balance.IsComplete OrElse
-                Not VelratoScopedAccountBalance.IsCurrent(balance)) Then
+                Not SilaScopedAccountBalance.IsCurrent(balance)) Then
                 Try
                     fallbackBalance = Await Task.Run(
-                        Function() VelratoInventoryAtomicOperations.ReadAccountBalance(
+                        Function() SilaInventoryAtomicOperations.ReadAccountBalance(
                             snapshotCs, snap.LineTree, balanceCurrencyId, sysCurrencyId))
                 Catch ex As Exception
                     VelratoFailureDiagnostics.Capture(ex, "VoucherLineReceipt.PrintBalanceFallback", "", Nothing)
@@ -579,7 +579,7 @@ Friend NotInheritable Class VelratoVoucherLineReceiptPrint
                 report.Margins.Right = 20
                 report.Margins.Left = 20
             End If
-            If Not VelratoScopedAccountBalance.IsCurrent(balance) AndAlso Not fallbackBalance.HasValue Then
+            If Not SilaScopedAccountBalance.IsCurrent(balance) AndAlso Not fallbackBalance.HasValue Then
                 VelratoCustomerPrintFields.HideUnavailableBalance(report)
             End If
             VelratoNumberDisplayHooks.BindOutput(report,

@@ -116,22 +116,22 @@ Friend NotInheritable Class VelratoWebElevatedRunner
             If result.OkSteps.Contains(VelratoWebElevatedPlan.StepServices) Then VelratoWebEvents.Add("شُغّل خادم سيلا ويب.")
             If result.OkSteps.Contains(VelratoWebElevatedPlan.StepProvision) AndAlso provision IsNot Nothing Then
                 Dim server = VelratoWebLocalServer.Locate()
-                VelratoWebProvisionMarker.WriteAfterSuccess(provision.Database, provision.DataSource, If(server Is Nothing, "", server.Version))
+                SilaWebProvisionMarker.WriteAfterSuccess(provision.Database, provision.DataSource, If(server Is Nothing, "", server.Version))
                 VelratoWebEvents.Add("رُبطت الشركة بخادم سيلا ويب المحلي.")
             End If
             If result.OkSteps.Contains(VelratoWebElevatedPlan.StepTls) Then
-                VelratoWebSecureLink.MarkConfigured(plan.TlsHost)
+                SilaWebSecureLink.MarkConfigured(plan.TlsHost)
                 VelratoWebEvents.Add("أُعدّ الرابط الآمن على الخادم: " & plan.TlsHost)
             End If
             If result.OkSteps.Contains(VelratoWebElevatedPlan.StepTunnel) Then
-                VelratoWebSecureLink.MarkTunnelConfigured(plan.TunnelHost)
+                SilaWebSecureLink.MarkTunnelConfigured(plan.TunnelHost)
                 VelratoWebEvents.Add("فُعّل الرابط الموحد داخل الشركة وخارجها: " & plan.TunnelHost)
             End If
             ' A reported step failure takes precedence over the exit code message.
             If result.FailedStep <> "" Then Return Fail(answer, StepFailure(result.FailedStep, prepared), result.FailedStep)
             If exitCode <> 0 Then Return Fail(answer, "لم تكتمل خطوة إذن المسؤول (رمز " & exitCode.ToString(Globalization.CultureInfo.InvariantCulture) & "). راجع سجلات الخادم في ProgramData\VelratoWeb\logs، ثم اضغط «تشغيل سيلا ويب».", "")
             Return answer
-        Catch ex As VelratoWebUacDeclinedException
+        Catch ex As SilaWebUacDeclinedException
             ' The code "uac" marks declined elevation separately from step names.
             Return Fail(answer, "لم يُمنح إذن المسؤول، فلم يُنفَّذ شيء من هذه الخطوة. اضغط «تشغيل سيلا ويب» ووافق على طلب ويندوز.", "uac")
         Catch ex As InvalidOperationException
@@ -148,7 +148,7 @@ Friend NotInheritable Class VelratoWebElevatedRunner
             ' Runs on every path, including early returns and the timeout, so the provision data,
             ' token file and result file are discarded.
             VelratoWebLocalServer.DiscardProvision(provision)
-            VelratoWebSecureLink.DiscardTunnelTokenFile(plan.TunnelTokenFile)
+            SilaWebSecureLink.DiscardTunnelTokenFile(plan.TunnelTokenFile)
             Try
                 If File.Exists(resultFile) Then File.Delete(resultFile)
             Catch ex As IOException

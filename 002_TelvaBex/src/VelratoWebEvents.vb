@@ -40,7 +40,7 @@ Public NotInheritable Class VelratoWebEvents
             _version += 1
         End SyncLock
         Try
-            Dim folder = VelratoWebSecureLink.TlsFolder()
+            Dim folder = SilaWebSecureLink.TlsFolder()
             Directory.CreateDirectory(folder)
             Dim logPath = Path.Combine(folder, FileName)
             ' Memory is updated before this write, so a disk failure still leaves the entry in
@@ -64,7 +64,7 @@ Public NotInheritable Class VelratoWebEvents
     ''' وإلا فمن الذاكرة.</summary>
     Public Shared Function Recent(count As Integer) As List(Of String)
         Try
-            Dim logPath = Path.Combine(VelratoWebSecureLink.TlsFolder(), FileName)
+            Dim logPath = Path.Combine(SilaWebSecureLink.TlsFolder(), FileName)
             If File.Exists(logPath) Then
                 Dim text As String
                 Using stream As FileStream = New FileStream(logPath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
@@ -89,7 +89,7 @@ Public NotInheritable Class VelratoWebEvents
     Public Shared Function Stamp() As Long
         Dim diskStamp As Long = 0
         Try
-            Dim logPath = Path.Combine(VelratoWebSecureLink.TlsFolder(), FileName)
+            Dim logPath = Path.Combine(SilaWebSecureLink.TlsFolder(), FileName)
             If File.Exists(logPath) Then
                 Dim writtenAt As Date = File.GetLastWriteTimeUtc(logPath)
                 diskStamp = writtenAt.Ticks

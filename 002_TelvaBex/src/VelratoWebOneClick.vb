@@ -108,7 +108,7 @@ Public NotInheritable Class VelratoWebOneClick
             outcome.Url = link.Url
             outcome.Secure = True
             outcome.Pending = ""
-            outcome.Message = "رابط سيلا ويب يعمل داخل الشركة وخارجها: " & VelratoWebAppUrl.ForUser(link.Url) &
+            outcome.Message = "رابط سيلا ويب يعمل داخل الشركة وخارجها: " & SilaWebAppUrl.ForUser(link.Url) &
                 " — افتحه على الهاتف أو امسح الرمز، ثم اختر من يدخل من الويب في القائمة."
         ElseIf link IsNot Nothing AndAlso link.Usable Then
             ' One friendly URL to ask for.
@@ -143,7 +143,7 @@ Public NotInheritable Class VelratoWebOneClick
             ' Trimmed because the note may be empty or padded. The message then ends right after
             ' the LAN address.
             outcome.Pending = note.Trim()
-            outcome.Message = "سيلا ويب يعمل على رابط الشبكة الداخلية " & VelratoWebAppUrl.ForUser(lan) & ". " & outcome.Pending
+            outcome.Message = "سيلا ويب يعمل على رابط الشبكة الداخلية " & SilaWebAppUrl.ForUser(lan) & ". " & outcome.Pending
         End If
     End Sub
 
@@ -172,19 +172,19 @@ Public NotInheritable Class VelratoWebOneClick
         Dim changed As Action = Sub()
                                     If progress IsNot Nothing Then progress(result)
                                 End Sub
-        Dim addStep As Func(Of String, VelratoWebOneClickStep) = Function(caption)
-                                                                  Dim item As New VelratoWebOneClickStep With {.Caption = caption}
+        Dim addStep As Func(Of String, SilaWebOneClickStep) = Function(caption)
+                                                                  Dim item As New SilaWebOneClickStep With {.Caption = caption}
                                                                   result.Steps.Add(item)
                                                                   changed()
                                                                   Return item
                                                               End Function
-        Dim setStep As Action(Of VelratoWebOneClickStep, String, String) =
+        Dim setStep As Action(Of SilaWebOneClickStep, String, String) =
             Sub(item, state, detail)
                 item.State = state
                 item.Detail = If(detail, "")
                 changed()
             End Sub
-        Dim stop_ As Func(Of VelratoWebOneClickStep, String, Boolean, SilaWebOneClickOutcome) =
+        Dim stop_ As Func(Of SilaWebOneClickStep, String, Boolean, SilaWebOneClickOutcome) =
             Function(item, message, needsUser)
                 ' Marks the current step failed, logs it to the web events and returns the shared
                 ' result. Steps after it are never added.
@@ -263,7 +263,7 @@ Public NotInheritable Class VelratoWebOneClick
                     If onlineUrl = "" Then
                         Return stop_(itemOnline,
                                      If(reg.Message = "", "تعذر تسجيل رابط الشركة على سحابة سيلا الآن. اضغط «تشغيل سيلا ويب» بعد قليل.", reg.Message),
-                                     Not VelratoWebSlug.IsTakenCode(reg.Code))
+                                     Not SilaWebSlug.IsTakenCode(reg.Code))
                     End If
                 End If
                 setStep(itemOnline, "done", "")
@@ -439,7 +439,7 @@ Public NotInheritable Class VelratoWebOneClick
         Finally
             ' The prepared package and the tunnel's token file are released whatever the outcome.
             host.ReleasePrepared()
-            VelratoWebSecureLink.DiscardTunnelTokenFile(tunnelTokenFile)
+            SilaWebSecureLink.DiscardTunnelTokenFile(tunnelTokenFile)
         End Try
     End Function
 
@@ -455,10 +455,10 @@ Public NotInheritable Class VelratoWebOneClick
         ' derived from the same base.
         Dim attempts = If(typed, 1, MaxCloudSlugAttempts)
         For i = 1 To attempts
-            result = host.RegisterOnline(VelratoWebSlug.Candidate(baseSlug, i))
+            result = host.RegisterOnline(SilaWebSlug.Candidate(baseSlug, i))
             ' Only a "taken" answer moves on to the next candidate. Success or any other failure
             ' returns at once.
-            If result.Ok OrElse Not VelratoWebSlug.IsTakenCode(result.Code) Then Return result
+            If result.Ok OrElse Not SilaWebSlug.IsTakenCode(result.Code) Then Return result
         Next
         Return result
     End Function
@@ -511,14 +511,14 @@ Friend NotInheritable Class VelratoWebOneClickHost
     End Sub
 
     Public Function IsCloud() As Boolean Implements ISilaWebOneClickHost.IsCloud
-        Return VelratoWebSecureLink.IsCloudCompany()
+        Return SilaWebSecureLink.IsCloudCompany()
     End Function
 
     Public Function ContractCurrent() As Boolean Implements ISilaWebOneClickHost.ContractCurrent
         If Not repo.IsInstalled() Then Return False
         ' Current only when the installed contract hash matches the embedded one. When nothing is
         ' installed this returns early without reading a hash.
-        Return Not VelratoWebContractUpkeep.NeedsUpdate(True, repo.InstalledContractHash(), VelratoWebContractUpkeep.EmbeddedHash)
+        Return Not SilaWebContractUpkeep.NeedsUpdate(True, repo.InstalledContractHash(), SilaWebContractUpkeep.EmbeddedHash)
     End Function
 
     Public Sub InstallContract() Implements ISilaWebOneClickHost.InstallContract
@@ -537,7 +537,7 @@ Friend NotInheritable Class VelratoWebOneClickHost
 
     Private Function MainView() As SilaWebMainDeviceView
         If mainDevice Is Nothing Then
-            mainDevice = VelratoWebMainDeviceGate.Read(repo.ConnectionString)
+            mainDevice = SilaWebMainDeviceGate.Read(repo.ConnectionString)
         End If
         Return mainDevice
     End Function
@@ -579,9 +579,9 @@ Friend NotInheritable Class VelratoWebOneClickHost
     End Function
 
     Public Function ServerLinkState() As String Implements ISilaWebOneClickHost.ServerLinkState
-        Dim marker = VelratoWebProvisionMarker.Read()
+        Dim marker = SilaWebProvisionMarker.Read()
         If marker Is Nothing Then Return VelratoWebOneClick.LinkMissing
-        Select Case VelratoWebProvisionMarker.StateOf(marker.Database, marker.Server, database, dataSource)
+        Select Case SilaWebProvisionMarker.StateOf(marker.Database, marker.Server, database, dataSource)
             Case SilaWebProvisionMarkerState.Current
                 Return VelratoWebOneClick.LinkCurrent
             Case SilaWebProvisionMarkerState.OtherDatabase
@@ -595,7 +595,7 @@ Friend NotInheritable Class VelratoWebOneClickHost
     End Function
 
     Public Function SecureLink() As SilaWebOneClickLink Implements ISilaWebOneClickHost.SecureLink
-        Dim status = VelratoWebSecureLink.Status()
+        Dim status = SilaWebSecureLink.Status()
         ' A status recorded for another database yields an empty link. The caller then treats the
         ' company as having no secure name. The comparison ignores case.
         If status.Database <> "" AndAlso Not String.Equals(status.Database, database, StringComparison.OrdinalIgnoreCase) Then
@@ -619,13 +619,13 @@ Friend NotInheritable Class VelratoWebOneClickHost
     End Function
 
     Public Function RenewSecureLink() As String Implements ISilaWebOneClickHost.RenewSecureLink
-        Dim renewed = VelratoWebSecureLink.RenewNow(repo.ConnectionString)
+        Dim renewed = SilaWebSecureLink.RenewNow(repo.ConnectionString)
         If Not renewed.Ok Then Return renewed.Message
         Return ""
     End Function
 
     Public Function RegisterSecureLink(slug As String, typed As Boolean) As SilaWebOneClickAnswer Implements ISilaWebOneClickHost.RegisterSecureLink
-        Dim registered = VelratoWebSecureLink.RegisterLan(slug, repo.ConnectionString, typed)
+        Dim registered = SilaWebSecureLink.RegisterLan(slug, repo.ConnectionString, typed)
         Return New SilaWebOneClickAnswer With {.Ok = registered.Ok, .Message = registered.Message, .Code = registered.Code}
     End Function
 
@@ -640,17 +640,17 @@ Friend NotInheritable Class VelratoWebOneClickHost
     End Function
 
     Public Function PrepareTunnel() As SilaWebOneClickTunnel Implements ISilaWebOneClickHost.PrepareTunnel
-        Dim ready = VelratoWebSecureLink.PrepareTunnelForOneClick()
+        Dim ready = SilaWebSecureLink.PrepareTunnelForOneClick()
         If ready Is Nothing Then Return Nothing
         Return New SilaWebOneClickTunnel With {.Host = ready.Host, .TokenFile = ready.TokenFile}
     End Function
 
     Public Function VerifyTunnel(budgetSeconds As Integer, progress As Action(Of Integer), token As CancellationToken) As Boolean Implements ISilaWebOneClickHost.VerifyTunnel
-        Return VelratoWebSecureLink.VerifyTunnel(TimeSpan.FromSeconds(budgetSeconds), progress, token)
+        Return SilaWebSecureLink.VerifyTunnel(TimeSpan.FromSeconds(budgetSeconds), progress, token)
     End Function
 
     Public Function VerifySecureLink(budgetSeconds As Integer, progress As Action(Of Integer), token As CancellationToken) As SilaWebOneClickAnswer Implements ISilaWebOneClickHost.VerifySecureLink
-        Dim verified = VelratoWebSecureLink.VerifyPending(TimeSpan.FromSeconds(budgetSeconds), progress, token)
+        Dim verified = SilaWebSecureLink.VerifyPending(TimeSpan.FromSeconds(budgetSeconds), progress, token)
         ' Success also requires an empty code. An Ok answer carrying any code counts as not
         ' verified.
         Return New SilaWebOneClickAnswer With {.Ok = verified.Ok AndAlso verified.Code = "", .Message = verified.Message, .Code = verified.Code}
@@ -661,18 +661,18 @@ Friend NotInheritable Class VelratoWebOneClickHost
     End Function
 
     Public Function OnlineUrl() As String Implements ISilaWebOneClickHost.OnlineUrl
-        Dim status = VelratoWebSecureLink.Status()
+        Dim status = SilaWebSecureLink.Status()
         If Not status.IsSet Then Return ""
         Return status.Url
     End Function
 
     Public Function RegisterOnline(slug As String) As SilaWebOneClickAnswer Implements ISilaWebOneClickHost.RegisterOnline
-        Dim provisioned = VelratoWebSecureLink.ProvisionOnline(slug)
+        Dim provisioned = SilaWebSecureLink.ProvisionOnline(slug)
         Return New SilaWebOneClickAnswer With {.Ok = provisioned.Ok, .Message = provisioned.Message, .Code = provisioned.Code, .NeedsUser = Not provisioned.Ok}
     End Function
 
     Public Function AutoSlug() As String Implements ISilaWebOneClickHost.AutoSlug
-        Return VelratoWebSlug.FromCompany(companyName, database)
+        Return SilaWebSlug.FromCompany(companyName, database)
     End Function
 
     Public Sub ReleasePrepared() Implements ISilaWebOneClickHost.ReleasePrepared

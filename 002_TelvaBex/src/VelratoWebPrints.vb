@@ -282,7 +282,7 @@ Partial Public NotInheritable Class VelratoWebPrints
         If shd Is Nothing Then Throw New SilaWebRejection("WEB_PRINT_NOT_FOUND", "")
         Dim formType As Long = Convert.ToInt64(Num(shd, "DocumentType"))
         ' الصلاحية: صلاحية الطباعة على مستوى المستند.
-        DemandPrint(user, VelratoPermissionCatalog.DocumentPermissionKey(formType, "Print"))
+        DemandPrint(user, SilaPermissionCatalog.DocumentPermissionKey(formType, "Print"))
         Dim prog As DataRow = user.Prog
         ' A user PaperType above 0 overrides the sheet and is stored one higher. User value 3
         ' becomes 2 (roll); user value 0 follows the sheet.
@@ -311,7 +311,7 @@ Partial Public NotInheritable Class VelratoWebPrints
         ApplyStoredLayout(cs, rep, reportName, sheetId)
         ' Form type 10 prints only lines with a nonzero KmiaPay.
         Dim extraCondition As String = "AND (HideRow=0 OR HideRow IS NULL) " & If(formType = 10, " AND b.KmiaPay<>0", "")
-        Dim tbl = Table(cs, VelratoFatoraPrintQueryBuilder.BuildFatoraPrintQuery("", documentId, sheetId, extraCondition, True))
+        Dim tbl = Table(cs, SilaFatoraPrintQueryBuilder.BuildFatoraPrintQuery("", documentId, sheetId, extraCondition, True))
         If tbl.Rows.Count = 0 Then Throw New SilaWebRejection("WEB_PRINT_NOT_FOUND", "")
 
         rep.DataSource = tbl

@@ -24,7 +24,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' also changes this length limit.
         Dim fileName As String = Text(body, "file_name", ImportMaxDocumentRows, "file_name")
         Dim extension As String = Path.GetExtension(fileName).ToLowerInvariant()
-        If fileName = "" OrElse Not VelratoImportFileReader.IsSupported(fileName) Then
+        If fileName = "" OrElse Not SilaImportFileReader.IsSupported(fileName) Then
             Throw New SilaWebRejection("WEB_SMART_IMPORT_FILE_TYPE", "file_name")
         End If
         Dim contentToken As JToken = body("content_base64")
@@ -52,7 +52,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim sheets As List(Of SilaImportSheet)
         Try
             File.WriteAllBytes(tempPath, buffer)
-            sheets = VelratoImportFileReader.ReadWorkbook(tempPath)
+            sheets = SilaImportFileReader.ReadWorkbook(tempPath)
         Catch ex As SilaWebRejection
             Throw
         Catch ex As Exception
@@ -86,7 +86,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' array.
         Dim headerIndex As Integer = -1
         Dim rowIndexes As New List(Of Integer)()
-        Dim fingerprint As VelratoDocumentFingerprint = sheet.Fingerprint
+        Dim fingerprint As SilaDocumentFingerprint = sheet.Fingerprint
         If fingerprint IsNot Nothing AndAlso fingerprint.IsResolved Then
             headerIndex = fingerprint.HeaderRowIndex
             ' Example: FirstLineRowIndex 5 and LineCount 3 give rows 5 to 7. A negative LineCount
@@ -230,7 +230,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             RequireStandardItemCard(prog)
             host.DefaultUnitName = CardDefaultUnit(prog, "", 0)
             host.CanCreateItems = True
-            setup.Profile = New VelratoItemImportProfile()
+            setup.Profile = New SilaItemImportProfile()
         ElseIf key = "accounts" Then
             ImportPrepareAccounts(c, tx, user, context, setup)
             setup.Profile = New VelratoTreeImportProfile()
@@ -250,7 +250,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             host.TreeCostID = user.TreeCostID
             ' CInt throws OverflowException if the sheet ID is beyond the Int32 range.
             setup.SheetID = CInt(host.DocumentType_Sheet)
-            setup.Profile = New VelratoItemJardMemoImportProfile()
+            setup.Profile = New SilaItemJardMemoImportProfile()
         End If
         Return setup
     End Function
@@ -298,7 +298,7 @@ Partial Public NotInheritable Class VelratoWebRequests
     Private Shared Sub ImportPrepareInvoice(c As SqlConnection, tx As SqlTransaction, user As WebUser, context As JObject, setup As ImportSetup)
         Dim kindName As String = Text(context, "kind", 30, "context.kind"), kind As Integer
         If Not ImportInvoiceKinds.TryGetValue(kindName, kind) Then Throw New SilaWebRejection("WEB_SMART_IMPORT_PROFILE_INVALID", "context.kind")
-        Demand(user, VelratoPermissionCatalog.DocumentPermissionKey(kind, "access"), "context.kind")
+        Demand(user, SilaPermissionCatalog.DocumentPermissionKey(kind, "access"), "context.kind")
         Dim sheetRow As DataRow = Sheet(c, tx, user, Id(context, "sheet_id", "context.sheet_id", True), kind), sheetID As Integer = Convert.ToInt32(NumberOf(sheetRow, "SheetID"))
         Dim storeID As Integer = Id(context, "store_id", "context.store_id", False)
         ' A missing or non-positive store ID falls back to the user's own store.
@@ -310,7 +310,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' These form types never check stock, whatever the sheet says. For other types, the check
         ' is also skipped when the sheet's SkipCheackItemMelsavel is 1.
         Dim isNoStock As Boolean = kind = 2 OrElse kind = 3 OrElse kind = 5 OrElse kind = 17 OrElse kind = 6 OrElse kind = 13 OrElse kind = 18 OrElse kind = 16
-        Dim invoiceSettings As New VelratoInvoiceImportSettings() With {.FormType = kind, .SheetID = sheetID, .FatoraID = 0, .StoreID = storeID,
+        Dim invoiceSettings As New SilaInvoiceImportSettings() With {.FormType = kind, .SheetID = sheetID, .FatoraID = 0, .StoreID = storeID,
             .AllowRepeatItem = NumberOf(prog, "AlowRepeateItem") <> 0D, .UserCanSkipStock = user.Can("inventory.skipitembalance.access"),
             .CheckStock = Not isNoStock AndAlso NumberOf(sheetRow, "SkipCheackItemMelsavel") <> 1D, .PriceRequired = user.Can("sales.showprice.access"),
             .CanChangePrice = user.Can("sales.changeprice.access"), .ExpiryEnabled = ExpiryDatesEnabled(c, tx),
@@ -328,7 +328,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         setup.FormType = kind
         setup.SheetID = sheetID
         setup.KindName = kindName
-        setup.Profile = New VelratoInvoiceLinesImportProfile(invoiceSettings)
+        setup.Profile = New SilaInvoiceLinesImportProfile(invoiceSettings)
     End Sub
 
     Private Shared Sub ImportPrepareJournal(c As SqlConnection, tx As SqlTransaction, user As WebUser, context As JObject, setup As ImportSetup)
@@ -362,13 +362,13 @@ Partial Public NotInheritable Class VelratoWebRequests
         End With
         setup.FormType = 11
         setup.SheetID = sheetID
-        setup.Profile = New VelratoQaidLinesImportProfile(settings)
+        setup.Profile = New SilaQaidLinesImportProfile(settings)
     End Sub
 
     Private Shared Sub ImportPrepareReceipts(c As SqlConnection, tx As SqlTransaction, user As WebUser, context As JObject, setup As ImportSetup)
         Dim kindName As String = Text(context, "kind", 30, "context.kind"), kind As Integer
         If Not ImportReceiptKinds.TryGetValue(kindName, kind) Then Throw New SilaWebRejection("WEB_SMART_IMPORT_PROFILE_INVALID", "context.kind")
-        Dim permission As String = VelratoPermissionCatalog.ReceiptPermissionKey(kind, "create")
+        Dim permission As String = SilaPermissionCatalog.ReceiptPermissionKey(kind, "create")
         ' An empty permission key means the receipt kind has no create permission, so the request
         ' is denied.
         If permission = "" Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "kind")

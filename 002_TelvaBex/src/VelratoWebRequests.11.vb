@@ -162,7 +162,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             End If
             CardHistory(c, tx, run, user.UserNo, "تعديل حساب",
                         "تعديل بيانات الحساب [ " & run.Number & " - " & run.Name & " ]")
-            VelratoAccountClassService.ClearCache()
+            SilaAccountClassService.ClearCache()
         End If
         CardCloseReasons(run)
     End Sub

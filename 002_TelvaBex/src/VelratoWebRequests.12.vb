@@ -40,7 +40,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         If facts.Family <> "E"c OrElse Not Present(body, "doc_type") OrElse Id(body, "doc_type", "doc_type", False) <> 21 Then Return Nothing
         Dim deleting As Boolean = facts.Deleting
         ' The posting lock is held before the re-verification.
-        VelratoInventoryAtomicOperations.AcquireInvoicePostingLock(c, tx)
+        SilaInventoryAtomicOperations.AcquireInvoicePostingLock(c, tx)
         Dim key As Long = BranchDocReceiptKey(c, tx, row, facts)
         ' A key of zero or less skips the query and is handled as a missing receipt. UPDLOCK with
         ' HOLDLOCK keeps the header row locked until the transaction ends, so the checks below and
@@ -66,8 +66,8 @@ Partial Public NotInheritable Class VelratoWebRequests
         facts.Key = key
         Dim sheetID As Integer = CInt(NumberOf(header, "DocumentType"))
         Dim documentID As Integer = CInt(NumberOf(header, "EsalID"))
-        VelratoReceiptLifecycle.LockReceipt(c, tx, documentID, sheetID)
-        Dim currentAfterCode As String = VelratoBranchDocPrint.Compute(c, tx, "E"c, key, facts.OriginRef = "")
+        SilaReceiptLifecycle.LockReceipt(c, tx, documentID, sheetID)
+        Dim currentAfterCode As String = SilaBranchDocPrint.Compute(c, tx, "E"c, key, facts.OriginRef = "")
         ' Force skips only this staleness check. The period lock, later activity and kind rights
         ' below still apply to an approved retry.
         If Not force AndAlso Not String.Equals(currentAfterCode, facts.Before, StringComparison.Ordinal) Then
@@ -115,7 +115,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Try
             BranchDocLinkedReceiptMutable(c, tx, target)
             If deleting Then
-                VelratoReceiptEntryService.DeleteWebReceipt(c, tx, sheetID, documentID, CInt(user.UserNo))
+                SilaReceiptEntryService.DeleteWebReceipt(c, tx, sheetID, documentID, CInt(user.UserNo))
                 ' COL_LENGTH lets this statement run on databases that have no EsalPrinted column.
                 Exec(c, tx, "IF COL_LENGTH(N'dbo.TblEsal',N'EsalPrinted') IS NOT NULL UPDATE dbo.TblEsal SET EsalPrinted=0 WHERE EsalID=@e AND DocumentType=@s", "@e", documentID, "@s", sheetID)
             Else
@@ -129,7 +129,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                 End If
             End If
             ' The print is recomputed after the write and returned as the new staleness marker.
-            Dim printAfterCode As String = VelratoBranchDocPrint.Compute(c, tx, "E"c, key, True)
+            Dim printAfterCode As String = SilaBranchDocPrint.Compute(c, tx, "E"c, key, True)
             Dim result As New Outcome With {.SheetID = sheetID, .DocumentID = documentID, .DocumentNo = target.DocumentNo,
                 .QaidID = target.QaidID, .Posted = True, .NoSideEffects = True,
                 .ResultCode = If(deleting, BranchDocDeleteKind, BranchDocEditKind),
@@ -300,7 +300,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         End If
 
         sheetName = Convert.ToString(sheetRow("SheetName"), CultureInfo.InvariantCulture)
-        dimensionTags = VelratoDimensionTags.QaidFragment(If(dims.ProjectID > 0, CObj(dims.ProjectID), ""), If(dims.BranchID > 0, CObj(dims.BranchID), ""), If(dims.ProjectItemID > 0, CObj(dims.ProjectItemID), ""))
+        dimensionTags = SilaDimensionTags.QaidFragment(If(dims.ProjectID > 0, CObj(dims.ProjectID), ""), If(dims.BranchID > 0, CObj(dims.BranchID), ""), If(dims.ProjectItemID > 0, CObj(dims.ProjectItemID), ""))
         FastSaveRequest = Nothing
         costCenterValue = CDec(tree2Cost)
         Dim gridRequest As Func(Of String, String, List(Of String)) = AddressOf WebJournal.GridLines
@@ -365,7 +365,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                 .SheetID = 7777, .DocumentID = workOrder, .ResultCode = "workorder.delete",
                 .ResultJson = BranchDocResultJson(offline, facts, "already_gone", "", Nothing)}
         End If
-        Dim afterCode As String = VelratoBranchDocPrint.ComputeWorkOrder(c, tx, workOrder)
+        Dim afterCode As String = SilaBranchDocPrint.ComputeWorkOrder(c, tx, workOrder)
         ' Force skips only the staleness check. The movement and right checks below still run on
         ' approval.
         If Not force AndAlso Not String.Equals(afterCode, before, StringComparison.Ordinal) Then
@@ -380,7 +380,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         End If
         ' The right is enforced only when the permission catalog knows the key; an unknown key
         ' leaves the delete ungated.
-        If VelratoPermissionCatalog.Find(WorkOrderDeleteRightKey) IsNot Nothing AndAlso Not user.Can(WorkOrderDeleteRightKey) Then
+        If SilaPermissionCatalog.Find(WorkOrderDeleteRightKey) IsNot Nothing AndAlso Not user.Can(WorkOrderDeleteRightKey) Then
             Return BranchDocWaiting(row, offline, facts, DesktopKindRightCode, "kind",
                 afterCode, 7777, 7777, workOrder, Nothing)
         End If

@@ -30,7 +30,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                 "WITH(HOLDLOCK) WHERE ISNULL(ProgGroupNo,0)=0 AND " &
                 "ISNULL(UseSubLedger,0)=1") <> 1 Then Throw _
             New SilaWebRejection("WEB_SUBLEDGER_DISABLED", "name")
-        Dim p As New VelratoPartyRecord With {
+        Dim p As New SilaPartyRecord With {
             .PartyName = Text(body, "name", 50, "name"),
             .Email = Text(body, "email", 50, "email"),
             .TaxNo = Text(body, "tax_number", 50, "tax_number"),
@@ -40,7 +40,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' history use the trimmed form.
         If p.PartyName.Trim() = "" Then Throw New SilaWebRejection(
             "WEB_NAME_REQUIRED", "name")
-        Dim id As Long = VelratoPartyService.CreateGeneralCardWithin(
+        Dim id As Long = SilaPartyService.CreateGeneralCardWithin(
             c, tx, p, user.UserNo, Function(n) user.Can("accountcards.party." & n))
         ' DocumentID is an Integer, so a larger new id is rejected rather than overflowing in
         ' CInt.
@@ -100,10 +100,10 @@ Partial Public NotInheritable Class VelratoWebRequests
             "WEB_SUBLEDGER_CONTROL_UNAVAILABLE",
             path & "subledger_control_id")
         Dim partyType As String = Convert.ToString(rows.Rows(0)("PartyType"), CultureInfo.InvariantCulture)
-        VelratoSubLedgerControlService.PrimeCustomTypes(user.ConnectionString)
-        Dim accessField As String = VelratoSubLedgerControlService.PartyTypePermission(
+        SilaSubLedgerControlService.PrimeCustomTypes(user.ConnectionString)
+        Dim accessField As String = SilaSubLedgerControlService.PartyTypePermission(
             partyType)
-        Dim accessRoots = VelratoPermissionCatalog.FindByLegacyField(accessField)
+        Dim accessRoots = SilaPermissionCatalog.FindByLegacyField(accessField)
         Dim selectable = accessRoots.Where(
                         Function(d) Not d.IsContainer AndAlso
                                     String.Equals(d.ActionName, "Access",
@@ -142,7 +142,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                 SilaWebRejection("WEB_SUBLEDGER_ACCOUNT_CHANGED",
                     path & "account_id")
             Return CInt(accountId)
-        Catch ex As VelratoPartyLinkException
+        Catch ex As SilaPartyLinkException
             Throw New SilaWebRejection("WEB_SUBLEDGER_ACCOUNT_UNAVAILABLE",
                 path & "subledger_control_id")
         End Try
@@ -185,7 +185,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "kind")
         Dim kind As String = kindToken.Value(Of String)()
         Dim family As Integer = InvoiceCommandFamily(kind)
-        Demand(user, VelratoPermissionCatalog.DocumentPermissionKey(family, "access"),
+        Demand(user, SilaPermissionCatalog.DocumentPermissionKey(family, "access"),
                "kind")
         Dim sheetId As Integer = Id(body, "sheet_id", "sheet_id", True)
         If sheetId <= 0 Then Throw New SilaWebRejection("WEB_ID_INVALID", "sheet_id")
@@ -194,7 +194,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim actualSheet As Integer = Convert.ToInt32(NumberOf(sh, "SheetID"))
         ' The approve intent needs both the approve permission and CanPostFromWeb for the resolved
         ' sheet.
-        Dim can As Boolean = user.Can(VelratoPermissionCatalog.DocumentPermissionKey(
+        Dim can As Boolean = user.Can(SilaPermissionCatalog.DocumentPermissionKey(
             family, "approve")) AndAlso
             CanPostFromWeb(c, tx, family, actualSheet)
         Return New Outcome With {.State = "done", .NoSideEffects = True,
@@ -339,7 +339,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "kind")
         Dim kind As String = kindToken.Value(Of String)()
         Dim family As Integer = InvoiceCommandFamily(kind)
-        Demand(user, VelratoPermissionCatalog.DocumentPermissionKey(family, "access"),
+        Demand(user, SilaPermissionCatalog.DocumentPermissionKey(family, "access"),
                "kind")
         Dim sheetId As Integer = Id(body, "sheet_id", "sheet_id", True)
         If sheetId <= 0 Then Throw New SilaWebRejection("WEB_ID_INVALID", "sheet_id")
@@ -359,7 +359,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             Dim askOrder As Boolean = NumberOf(ProgRow(c, tx, user),
                     "EnterFatoraGarmetra") = 1 AndAlso
                 family <> 17 AndAlso family <> 18 AndAlso
-                VelratoLegacyOrderLink.RuleApplies(c, tx)
+                SilaLegacyOrderLink.RuleApplies(c, tx)
             Dim canSkip As Boolean = user.Can(
                 "workorders.skipinvoices.access")
             order = New JObject(

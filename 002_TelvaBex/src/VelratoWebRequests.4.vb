@@ -18,7 +18,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                                            Optional capturedUtc As Date? = Nothing) As PreparedInvoice
         ' When present, the intent overrides the permission-based posting decision near the end.
         Dim requestedIntent As Boolean? = ReadInvoiceEntryIntent(body)
-        Dim access As String = VelratoPermissionCatalog.DocumentPermissionKey(kind, "access")
+        Dim access As String = SilaPermissionCatalog.DocumentPermissionKey(kind, "access")
         ' A kind without a document permission key is refused before any other check.
         If access = "" Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
         DemandKind(user, access)
@@ -690,19 +690,19 @@ Partial Public NotInheritable Class VelratoWebRequests
             ' Gift lines are added after the stock check, so their quantities are not part of it.
             AddWebGiftLines(c, tx, user, kind, sheetRow, draft,
                             nativeLines, storeId, fixedSheet = 0, desktopLines)
-            approve = user.Can(VelratoPermissionCatalog.DocumentPermissionKey(1L, "approve"))
+            approve = user.Can(SilaPermissionCatalog.DocumentPermissionKey(1L, "approve"))
         ElseIf kind = 3 Then
-            approve = user.Can(VelratoPermissionCatalog.DocumentPermissionKey(3L, "approve"))
+            approve = user.Can(SilaPermissionCatalog.DocumentPermissionKey(3L, "approve"))
         ElseIf kind = 2 Then
             ' A purchase posts only if web posting is allowed for its book; a return needs the
             ' permission alone, and other kinds never post by default.
-            approve = user.Can(VelratoPermissionCatalog.DocumentPermissionKey(2L, "approve")) _
+            approve = user.Can(SilaPermissionCatalog.DocumentPermissionKey(2L, "approve")) _
                       AndAlso CanPostFromWeb(c, tx, 2, realSheet)
         End If
         If requestedIntent.HasValue Then
             If requestedIntent.Value Then
                 Demand(user,
-                       VelratoPermissionCatalog.DocumentPermissionKey(kind, "approve"),
+                       SilaPermissionCatalog.DocumentPermissionKey(kind, "approve"),
                        "intent")
                 If Not CanPostFromWeb(c, tx, kind, realSheet) _
                     Then Throw New SilaWebRejection("WEB_APPROVE_IN_DESKTOP",

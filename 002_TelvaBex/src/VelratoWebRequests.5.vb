@@ -24,7 +24,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             Dim settingText = If(flag Is Nothing OrElse Convert.IsDBNull(flag), "", Convert.ToString(flag, CultureInfo.InvariantCulture))
             ' When the setting column exists its value decides alone; a null or empty value means
             ' off and does not fall back to the license check.
-            Return If(settingText <> "", VelratoExpiryDateSettings.IsOn(settingText), False)
+            Return If(settingText <> "", SilaExpiryDateSettings.IsOn(settingText), False)
         End If
         Try
             ' A failure while checking the license counts as disabled.
@@ -86,7 +86,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' depends on that.
         Dim claims = request IsNot Nothing AndAlso (kind = 8 OrElse kind = 9)
         Allow(body, "", ReceiptFieldNames(claims))
-        Dim create = VelratoPermissionCatalog.ReceiptPermissionKey(kind, "create")
+        Dim create = SilaPermissionCatalog.ReceiptPermissionKey(kind, "create")
         If create = "" Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
         ' Both rights are demanded before the offline duplicate lookup, so replaying an earlier
         ' submission still needs create and approve rights.
@@ -131,7 +131,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim heldOpen = treeTail.Count > 0
         If heldOpen AndAlso replay IsNot Nothing Then replay.DeferLinks()
         Dim shift = OpenShift(c, tx, user, Nothing)
-        Dim saved = VelratoReceiptEntryService.SaveWebReceipt(
+        Dim saved = SilaReceiptEntryService.SaveWebReceipt(
             c, tx, draft, CInt(user.UserNo), shift, shiftDate, desktopRequestActive, replay)
         TagReceipt(c, tx, saved.DocumentType, saved.EsalID, saved.QaidID, dimensions, False)
         ' Settlements are gathered only for desktop rows and are stored with the offline
@@ -161,12 +161,12 @@ Partial Public NotInheritable Class VelratoWebRequests
         Catch
             currencyRights = False
         End Try
-        VelratoReceiptEntryService.ApplyWebReceiptCurrency(
+        SilaReceiptEntryService.ApplyWebReceiptCurrency(
             c, tx, draft, saved.QaidID, saved.EsalID, BaseCurrency(c, tx), currencyRights, settlements)
     End Sub
 
     Private Shared Sub DemandReceiptApprove(user As WebUser, kind As Integer)
-        Dim key = VelratoPermissionCatalog.ReceiptPermissionKey(kind, "approve")
+        Dim key = SilaPermissionCatalog.ReceiptPermissionKey(kind, "approve")
         ' A kind with no approve key is refused outright.
         If key = "" Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "kind")
         Demand(user, key, "kind")
@@ -282,13 +282,13 @@ Partial Public NotInheritable Class VelratoWebRequests
     Private Shared Function AccountTxnRightsOf(c As SqlConnection, tx As SqlTransaction, user As WebUser) As SilaAccountTxnRights
         Dim rights As New SilaAccountTxnRights
         For Each receiptKind In {8, 9, 12}
-            Dim createKey = VelratoPermissionCatalog.ReceiptPermissionKey(receiptKind, "create")
-            Dim approveKey = VelratoPermissionCatalog.ReceiptPermissionKey(receiptKind, "approve")
+            Dim createKey = SilaPermissionCatalog.ReceiptPermissionKey(receiptKind, "create")
+            Dim approveKey = SilaPermissionCatalog.ReceiptPermissionKey(receiptKind, "approve")
             ' A kind is listed only when both its keys exist and the user holds both rights.
             If createKey <> "" AndAlso approveKey <> "" AndAlso user.Can(createKey) AndAlso user.Can(approveKey) Then rights.ReceiptKinds.Add(receiptKind)
         Next
         ' Falls back to the journal access key when the catalogue has no create key.
-        Dim journal = If(VelratoPermissionCatalog.Find("accounting.journal.create") IsNot Nothing, "accounting.journal.create", "accounting.journal.access")
+        Dim journal = If(SilaPermissionCatalog.Find("accounting.journal.create") IsNot Nothing, "accounting.journal.create", "accounting.journal.access")
         rights.CanJournal = user.Can(journal)
         rights.SeeHiddenAccounts = user.Can("accounting.hideaccounts.access")
         rights.SkipAccountNature = user.Can("accounting.skipaccountnature.access")

@@ -49,7 +49,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim documentId As Integer = Id(body, "document_id", "document_id", True)
         ' Taken before the locked header read. Keep this order so every path takes the posting
         ' lock first and the header lock second.
-        VelratoInventoryAtomicOperations.AcquireInvoicePostingLock(c, tx)
+        SilaInventoryAtomicOperations.AcquireInvoicePostingLock(c, tx)
         ' f.DocumentType holds the sheet id and s.DocumentType holds the kind. The filter on 14
         ' makes a non-manufacturing sheet come back as not found rather than as a kind error.
         Dim header As DataTable = VelratoStoreRepository.Table(c, tx,
@@ -63,7 +63,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         DemandClassifiedLevel(user, row)
         DemandInvoiceVisible(c, tx, user, row)
         Dim sheetRow As DataRow = Sheet(c, tx, user, sheetId, 14)
-        Dim key As String = VelratoPermissionCatalog.DocumentPermissionKey(14L, action)
+        Dim key As String = SilaPermissionCatalog.DocumentPermissionKey(14L, action)
         If key = "" Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "kind")
         Demand(user, key, "kind")
         ' Waiting is true only for DocumentWait=1. Any other value, including NULL read as 0, is
@@ -154,7 +154,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         If entryIntent.HasValue AndAlso Not entryIntent.Value AndAlso Not target.Waiting Then _
             Throw New SilaWebRejection("WEB_EXPLICIT_APPROVAL_REQUIRED", "intent")
         DemandStamp(c, tx, "v1_core_invoice_stamp", target.SheetID, target.DocumentID, body)
-        Dim postKey As String = VelratoPermissionCatalog.DocumentPermissionKey(target.Kind, "approve")
+        Dim postKey As String = SilaPermissionCatalog.DocumentPermissionKey(target.Kind, "approve")
         Dim postAllowed As Boolean = CanPostFromWeb(c, tx, target.Kind, target.SheetID)
         Dim approveEditedDocument As Boolean = False
         ' A posted document is re-opened before saving: order kinds by setting DocumentWait=1,
@@ -298,7 +298,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim documentId As Integer = Id(body, "document_id", "document_id", True)
         ' Locks the receipt before the header is read under UPDLOCK, so concurrent edits of the
         ' same receipt run one after another.
-        VelratoReceiptLifecycle.LockReceipt(c, tx, documentId, sheetId)
+        SilaReceiptLifecycle.LockReceipt(c, tx, documentId, sheetId)
         Dim header As DataTable = VelratoStoreRepository.Table(c, tx,
             "SELECT e.*,s.DocumentType AS FormType FROM dbo.TblEsal e WITH(UPDLOCK,HOLDLOCK) JOIN dbo.TblSheet s ON s.SheetID=e.DocumentType WHERE e.EsalID=@d AND e.DocumentType=@s",
             "@d", documentId, "@s", sheetId)
@@ -317,7 +317,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim sheetRow As DataRow = Sheet(c, tx, user, sheetId, kind)
         DemandFromWeb(c, tx, sheetId, documentId, LockFamilyReceipt)
         ' The permission key depends on whether the receipt is still waiting.
-        Dim key As String = StateAwareKey(Function(operation As String) VelratoPermissionCatalog.ReceiptPermissionKey(kind, operation), action, NumberOf(row, "DocumentWait") = 1D)
+        Dim key As String = StateAwareKey(Function(operation As String) SilaPermissionCatalog.ReceiptPermissionKey(kind, operation), action, NumberOf(row, "DocumentWait") = 1D)
         If key = "" Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "kind")
         Demand(user, key, "kind")
         Dim target As New DocTarget() With {.SheetID = sheetId, .DocumentID = documentId, .Kind = kind, .Header = row, .SheetRow = sheetRow,
@@ -359,7 +359,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim t As DocTarget = LoadReceiptTarget(c, tx, user, body, "edit")
         DemandClassifiedEditTarget(user, t)
         ' الحفظ بعد الاعتماد = اعتمادٌ يمسك المتغيّرات والصلاحية
-        Demand(user, VelratoPermissionCatalog.ReceiptPermissionKey(t.Kind, "approve"), "kind")
+        Demand(user, SilaPermissionCatalog.ReceiptPermissionKey(t.Kind, "approve"), "kind")
         ' editing:=True, so only waiting receipts can be edited.
         DemandReceiptMutable(c, tx, t, True)
         DemandStamp(c, tx, "v1_core_receipt_stamp", t.SheetID, t.DocumentID, body)
@@ -376,11 +376,11 @@ Partial Public NotInheritable Class VelratoWebRequests
         DemandRequiredProject(user, dims, "project_id", New Integer() {draft.DebitAccountId, draft.CreditAccountId})
         ' The item's current amount on this document is passed, so the budget alert weighs only
         ' the change. Example: 500 already booked and 700 now adds 200.
-        Dim previousItemAmount As Decimal = If(dims.ProjectItemID > 0, VelratoProjectItemService.DocumentItemAmount(user.ConnectionString, CLng(t.SheetID), CLng(t.DocumentID), dims.ProjectItemID), 0D)
+        Dim previousItemAmount As Decimal = If(dims.ProjectItemID > 0, SilaProjectItemService.DocumentItemAmount(user.ConnectionString, CLng(t.SheetID), CLng(t.DocumentID), dims.ProjectItemID), 0D)
         ' The amount is converted at the draft's rate and rounded to 3 places. Example: 100.5 ×
         ' 3.75 = 376.875.
         MarkBudgetAlerts(c, tx, New VelratoProjectBudgetAlert() {BudgetAlert(user, dims, "project_item_id", draft.DebitAccountId, draft.CreditAccountId, Decimal.Round(draft.Amount.GetValueOrDefault() * draft.CurrSarf, 3), previousItemAmount)})
-        Dim result As VelratoReceiptEntrySaveResult = VelratoReceiptEntryService.ReplaceWebReceipt(c, tx, t.DocumentID, draft, CInt(user.UserNo))
+        Dim result As VelratoReceiptEntrySaveResult = SilaReceiptEntryService.ReplaceWebReceipt(c, tx, t.DocumentID, draft, CInt(user.UserNo))
         ' The last flag is set when the loaded document already carried dimensions.
         TagReceipt(c, tx, t.SheetID, t.DocumentID, result.QaidID, dims, Not documentDims.IsEmpty)
         ApplyReceiptCurrency(c, tx, draft, result, Nothing)

@@ -49,7 +49,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             End If
             Allow(body, "", allowed)
         End If
-        Dim createKey As String = VelratoPermissionCatalog.DocumentPermissionKey(kind, "create")
+        Dim createKey As String = SilaPermissionCatalog.DocumentPermissionKey(kind, "create")
         ' An empty key means the kind has no document permissions, so it is refused before any
         ' other check.
         If createKey = "" Then
@@ -348,7 +348,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                 End If
                 ' Lines priced from purchase cost use the price converted to a base-unit cost,
                 ' rounded to 6 places. Other kinds carry the item's stored cost.
-                lineCost = If(kindRule.CostFromPrice, Decimal.Round(VelratoItemCostService.ConvertToBaseUnitCost(unitPrice, docRate, unitFactor), 6), itemCost)
+                lineCost = If(kindRule.CostFromPrice, Decimal.Round(SilaItemCostService.ConvertToBaseUnitCost(unitPrice, docRate, unitFactor), 6), itemCost)
                 draft.Items.Add(New VelratoInvoiceEntryLineDraft() With {
                     .ItemId = itemID,
                     .ItemName = CStr(itemRow("ItemName")),
@@ -396,7 +396,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             End If
             reasons.AddRange(review.Reasons)
         End If
-        Dim approveKey As String = VelratoPermissionCatalog.DocumentPermissionKey(kind, "approve")
+        Dim approveKey As String = SilaPermissionCatalog.DocumentPermissionKey(kind, "approve")
         Dim post As Boolean
         ' Edits use the caller's posting choice. An explicit post request needs approval and web
         ' posting for the book, and posts only with no reasons. Without a request, auto-posting

@@ -334,13 +334,13 @@ Partial Public NotInheritable Class VelratoWebRequests
             ' computed.
             If capture Is Nothing Then
                 Dim authority = VelratoAiArtifactAuthority.Capture(connectionString, user.UserNo, user.Dims.SessionID)
-                Dim nativeStatement As VelratoWebNativeStatement = Nothing,
+                Dim nativeStatement As SilaWebNativeStatement = Nothing,
                     amount As Decimal,
                     currency = ""
                 If isClaim AndAlso Not statement Then
                     amount = ReadNativeClaimAmount(connectionString, user, account, toDate, currency)
                 Else
-                    nativeStatement = VelratoScopedAccountBalance.ReadWebStatement(
+                    nativeStatement = SilaScopedAccountBalance.ReadWebStatement(
                         connectionString, user.Dims.SessionID, user.UserNo, account.TreeID,
                         fromDate, toDate, Nothing, 0, Nothing, Nothing, "accounting.accountmovement", False, True)
                     amount = nativeStatement.Amount(0, "__Number_TreeMelsavel") + nativeStatement.Amount(1, "__Number_TreeMelsavel")

@@ -83,7 +83,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' tags, because NULLIF stores zeros as NULL.
         If d Is Nothing OrElse (d.IsEmpty AndAlso Not replacing) Then Return
         VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET BranchID=NULLIF(@b,0),ProjectID=NULLIF(@p,0),ProjectItemID=NULLIF(@i,0) WHERE FatoraID=@f AND DocumentType=@s", "@b", d.BranchID, "@p", d.ProjectID, "@i", If(d.ProjectID > 0, d.ProjectItemID, 0L), "@f", fatoraId, "@s", sheetId)
-        VelratoDimensionTags.ApplyInvoiceDimensions(c, tx, fatoraId, sheetId, True, True)
+        SilaDimensionTags.ApplyInvoiceDimensions(c, tx, fatoraId, sheetId, True, True)
     End Sub
 
     Private Shared Sub TagReceipt(ByVal c As SqlClient.SqlConnection, ByVal tx As SqlClient.SqlTransaction,
@@ -165,7 +165,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' "offline" is accepted only when a request row is given.
         Allow(body, "", If(request IsNot Nothing, CurrencyFields.Concat({"offline"}).ToArray(), CurrencyFields))
 
-        Dim key = VelratoPermissionCatalog.ReceiptPermissionKey(kind, "create")
+        Dim key = SilaPermissionCatalog.ReceiptPermissionKey(kind, "create")
         ' A kind with no receipt permission key is refused outright.
         If key = "" Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "kind")
         Demand(user, key, "kind")
@@ -338,7 +338,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         If desktop IsNot Nothing Then Return SaveCurrencyDesktop(c, tx, user, draft, dims, kind, offline, desktop, Nothing)
 
         ' The posted path never carries charges or an effective date.
-        Dim esal = VelratoReceiptEntryService.SaveWebCurrencyEsal(c, tx, draft, CType(user.UserNo, Integer), OpenShift(c, tx, user, Nothing), Nothing, False, Nothing)
+        Dim esal = SilaReceiptEntryService.SaveWebCurrencyEsal(c, tx, draft, CType(user.UserNo, Integer), OpenShift(c, tx, user, Nothing), Nothing, False, Nothing)
         ' A non-replacing tag, so empty dimensions leave the receipt untagged.
         TagReceipt(c, tx, esal.DocumentType, esal.EsalID, esal.QaidID, dims, False)
         Dim result = New Outcome With {.SheetID = esal.DocumentType, .DocumentID = esal.EsalID, .DocumentNo = esal.DocumentNo, .QaidID = esal.QaidID, .Posted = True}
@@ -358,7 +358,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                                                 Optional ByVal charges As SilaCurrencyEsalCharges = Nothing) As Outcome
         Dim shiftId = OpenShift(c, tx, user, desktop)
         ' The True flag and the review's effective date mark this save as unposted.
-        Dim esal = VelratoReceiptEntryService.SaveWebCurrencyEsal(c, tx, d, CType(user.UserNo, Integer), shiftId, desktop.EffectiveDate, True, charges)
+        Dim esal = SilaReceiptEntryService.SaveWebCurrencyEsal(c, tx, d, CType(user.UserNo, Integer), shiftId, desktop.EffectiveDate, True, charges)
         TagReceipt(c, tx, esal.DocumentType, esal.EsalID, esal.QaidID, dims, False)
         Dim result = New Outcome With {.SheetID = esal.DocumentType, .DocumentID = esal.EsalID, .DocumentNo = esal.DocumentNo, .QaidID = esal.QaidID, .Posted = False}
         If offline IsNot Nothing Then CompleteOffline(c, tx, offline, "TblEsal", "EsalID", esal.EsalID, esal.DocumentType, DesktopCurrencyReasons(desktop), result, DesktopReviewJson(desktop))
@@ -391,7 +391,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             Dim here = "charges[" & (sequence - 1).ToString(CultureInfo.InvariantCulture) & "]"
             Allow(line, here & ".", {"amount", "account_id", "pay_account_id", "load_on_cost", "currency_id", "rate", "note"})
 
-            Dim ch As New VelratoCurrencyEsalChargeLine With {
+            Dim ch As New SilaCurrencyEsalChargeLine With {
                 .Amount = DesktopLineAmount(line, "amount", here & ".amount"),
                 .TreeID = Id(line, "account_id", here & ".account_id", False),
                 .PayTreeID = Id(line, "pay_account_id", here & ".pay_account_id", True),
@@ -418,10 +418,10 @@ Partial Public NotInheritable Class VelratoWebRequests
             Next
             charges.Lines.Add(ch)
         Next
-        Dim balanceError = VelratoCurrencyEsalChargeService.Validate(charges.Lines, kind = 19, d.BaseCurrencyId)
+        Dim balanceError = SilaCurrencyEsalChargeService.Validate(charges.Lines, kind = 19, d.BaseCurrencyId)
         ' The service's message is kept as the inner exception.
         If balanceError <> "" Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "charges", New InvalidOperationException(balanceError))
-        charges.Legs = VelratoCurrencyEsalChargeService.BuildLegs(charges.Lines, kind = 19, d.BaseCurrencyId)
+        charges.Legs = SilaCurrencyEsalChargeService.BuildLegs(charges.Lines, kind = 19, d.BaseCurrencyId)
         ' This is the cost centre of the cashbox leg. Kind 20 takes the debit one and every other
         ' kind takes the credit one. This matches the cashbox being debited when selling and
         ' credited when buying.

@@ -123,8 +123,8 @@ Partial Public NotInheritable Class VelratoWebRequests
     Friend Shared Function BatchApproveRightKey(ByVal serviceKind As String, ByVal documentType As Integer) As String
         If serviceKind = "workorder.delete" Then Return WorkOrderDeleteRightKey
         If serviceKind = BatchBranchDocService Then Return BranchDocApproveKey(documentType)
-        If serviceKind = "invoice.approve" Then Return VelratoPermissionCatalog.DocumentPermissionKey(documentType, "approve")
-        If serviceKind = "receipt.approve" Then Return VelratoPermissionCatalog.ReceiptPermissionKey(documentType, "approve")
+        If serviceKind = "invoice.approve" Then Return SilaPermissionCatalog.DocumentPermissionKey(documentType, "approve")
+        If serviceKind = "receipt.approve" Then Return SilaPermissionCatalog.ReceiptPermissionKey(documentType, "approve")
         If serviceKind = "financialtxn.approve" Then Return FinancialTxnKey("approve")
         If serviceKind = BatchCountService Then Return CountApproveKey
         If serviceKind = BatchShiftService Then Return "shifts.close.access"
@@ -151,7 +151,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             If ArrivedWithTotalsDiffer(connectionString, requestId) Then Return
             ' So does a marble movement whose review recorded findings.
             If payload("marble") IsNot Nothing AndAlso ArrivedWithMarbleReview(connectionString, requestId) Then Return
-            Dim outcomeApproved As VelratoWebBatchApproveResult
+            Dim outcomeApproved As SilaWebRequests.SilaWebBatchApproveResult
             ' Ordered kinds are checked on their own connection before approval, and a blocked one
             ' is kept waiting under DesktopApproveOrderCode.
             If DesktopApproveOrderedKind(kind) Then

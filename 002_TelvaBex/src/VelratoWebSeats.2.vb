@@ -73,7 +73,7 @@ Public NotInheritable Class VelratoWebSeats
         Dim forced As ISilaWebSeatTransport = TestTransport
         If forced IsNot Nothing Then Return forced
         ' When the service is not available, the NotVelrato route is returned with no seats.
-        If Not VelratoWebAvailability.IsAvailable Then Return New VelratoWebNoSeatTransport(VelratoWebSeatRoute.NotVelrato)
+        If Not SilaWebAvailability.IsAvailable Then Return New VelratoWebNoSeatTransport(VelratoWebSeatRoute.NotVelrato)
 
         Try
             If VelratoCloudRuntime.UsesManagedEntitlement Then Return New VelratoWebCloudSeatTransport
@@ -83,9 +83,9 @@ Public NotInheritable Class VelratoWebSeats
 
         Dim lic As SilaLicenseWork = VelratoActivationRuntime.CaptureLicenseWork()
 
-        If lic IsNot Nothing AndAlso lic.Route = VelratoLicenseRoute.Grouped Then Return New VelratoWebGroupedSeatTransport
+        If lic IsNot Nothing AndAlso lic.Route = SilaLicenseRoute.Grouped Then Return New VelratoWebGroupedSeatTransport
         ' نظام قديم له ترخيص مقاعد دائم.
-        If lic IsNot Nothing AndAlso lic.Route = VelratoLicenseRoute.Legacy AndAlso VelratoActivationRuntime.HasPerpetualSeatLicense() Then
+        If lic IsNot Nothing AndAlso lic.Route = SilaLicenseRoute.Legacy AndAlso VelratoActivationRuntime.HasPerpetualSeatLicense() Then
             Return New VelratoWebPerpetualSeatTransport
         End If
         ' نظام قديم بلا ترخيص مقاعد.

@@ -299,7 +299,7 @@ Public NotInheritable Class VelratoWebCloudSeatTransport
                     End Using
                 End Function).GetAwaiter().GetResult()
             Return VelratoWebSeats.FromCloudReply(reply)
-        Catch ex As VelratoCloudRequestException
+        Catch ex As SilaCloudRequestException
             ' A refusal the service sent back is mapped by HTTP status and server code, not
             ' treated as a connectivity failure.
             Return VelratoWebSeats.FromCloudFailure(ex.StatusCode, ex.ServerCode)

@@ -287,7 +287,7 @@ Friend NotInheritable Class VelratoWebServerDownloader
             End If
             Try
                 Return InstallOutcome(RunInstaller(prepared.SetupPath, prepared.Version), prepared.Version)
-            Catch ex As VelratoWebUacDeclinedException
+            Catch ex As SilaWebUacDeclinedException
                 Return New SilaWebProvisionResult(False,
                     "لم يُمنح إذن المسؤول، فلم يُثبَّت خادم سيلا ويب. اضغط «خادم سيلا ويب» مرة أخرى ووافق على طلب ويندوز.")
             Catch ex As Exception When TypeOf ex Is UnauthorizedAccessException OrElse
@@ -442,7 +442,7 @@ Friend NotInheritable Class VelratoWebServerDownloader
     Friend Shared Function RunInstaller(setupPath As String, version As String) As Integer
         If TestInstallerExitCode.HasValue Then
             If TestInstallerExitCode.Value = 0 Then
-                VelratoWebLocalServer.TestInstall = New VelratoWebServerInstall With {
+                VelratoWebLocalServer.TestInstall = New SilaWebServerInstall With {
                     .InstallDir = Path.GetDirectoryName(setupPath),
                     .Version = version}
             End If

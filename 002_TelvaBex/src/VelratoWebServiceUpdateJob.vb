@@ -34,7 +34,7 @@ Friend NotInheritable Class VelratoWebServiceUpdateJob
         Try
             ' The URL is checked before anything else, so a rejected URL fails without
             ' locating the server or starting PowerShell.
-            If String.IsNullOrWhiteSpace(manifestUrl) OrElse Not VelratoClientUpdateChannel.IsAllowedUrl(manifestUrl) Then
+            If String.IsNullOrWhiteSpace(manifestUrl) OrElse Not SilaClientUpdateChannel.IsAllowedUrl(manifestUrl) Then
                 Return Failed("رابط قائمة تحديث خادم الويب غير صالح.")
             End If
 
@@ -164,7 +164,7 @@ Friend NotInheritable Class VelratoWebServiceUpdateJob
             End If
 
             Return Failed("لم تكتمل خطوة تحديث الخادم؛ أعد «تشغيل الآن» من «خدمات سيلا» أو راجع سجلات الخادم في ProgramData\VelratoWeb\logs.")
-        Catch ex As VelratoWebUacDeclinedException
+        Catch ex As SilaWebUacDeclinedException
             Return Failed("أُلغي إذن المسؤول؛ أعد «تشغيل الآن» من «خدمات سيلا» ووافق على النافذة.")
         Catch ex As Exception
             Return Failed("تعذر تحديث الخادم بإذن مسؤول: " & ex.GetType().Name)

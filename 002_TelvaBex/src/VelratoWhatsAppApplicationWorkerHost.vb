@@ -108,7 +108,7 @@ Friend NotInheritable Class VelratoWhatsAppApplicationWorkerHost
     End Function
 
     Friend Shared Function CreateQuiescenceController(ownerKey As String) As ISilaWhatsAppWorkerQuiescenceController
-        Return New VelratoWhatsAppApplicationWorkerQuiescenceController(Owner, ownerKey)
+        Return New SilaWhatsAppApplicationWorkerQuiescenceController(Owner, ownerKey)
     End Function
 
     Private Shared Function RunningResult(isRunning As Boolean) As SilaWhatsAppApplicationWorkerStartResult

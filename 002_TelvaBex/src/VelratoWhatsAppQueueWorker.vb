@@ -61,8 +61,8 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
         ' The scheduler and monitor default here, so they are never null later. A null recovery
         ' gate means recovery is never pending. A null resource authorization skips all seat
         ' checks.
-        _heartbeatScheduler = If(heartbeatScheduler, New VelratoWhatsAppHeartbeatScheduler())
-        _authorizationMonitor = If(authorizationMonitor, New VelratoWhatsAppAuthorizationMonitor())
+        _heartbeatScheduler = If(heartbeatScheduler, New SilaWhatsAppHeartbeatScheduler())
+        _authorizationMonitor = If(authorizationMonitor, New SilaWhatsAppAuthorizationMonitor())
         _runtimeOwnerKey = ResolveMaintenanceOwnerKey(store, runtimeOwnerKey)
         _recoveryGate = recoveryGate
         _requireConnectedSession = requireConnectedSession
@@ -111,7 +111,7 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
     Friend Sub RequestStatusSync()
         ' Clears the status-sync gate for this owner key. RefreshIdleSessionStatusAsync must pass
         ' that gate before querying the provider.
-        VelratoWhatsAppStatusSyncGate.Reset(_runtimeOwnerKey)
+        SilaWhatsAppStatusSyncGate.Reset(_runtimeOwnerKey)
     End Sub
 
     ''' <summary>
@@ -390,7 +390,7 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
             ' Expired leases are recovered on every pass. Attachment byte purging runs only when
             ' the maintenance gate for this owner key admits it.
             _store.RecoverExpired(now)
-            If VelratoWhatsAppHourlyMaintenanceGate.TryEnter(_runtimeOwnerKey, now) Then
+            If SilaWhatsAppHourlyMaintenanceGate.TryEnter(_runtimeOwnerKey, now) Then
                 _store.PurgeAcceptedAttachmentBytes(now)
                 _store.CleanupExpiredAttachmentBytes(now)
             End If
@@ -858,7 +858,7 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
         If Not _requireConnectedSession OrElse device Is Nothing OrElse
            String.IsNullOrWhiteSpace(device.SessionId) OrElse
            TypeOf _store IsNot IVelratoWhatsAppSessionStatusSink OrElse
-           Not VelratoWhatsAppStatusSyncGate.TryEnter(_runtimeOwnerKey, _clock.UtcNow()) Then
+           Not SilaWhatsAppStatusSyncGate.TryEnter(_runtimeOwnerKey, _clock.UtcNow()) Then
             Return
         End If
         Try

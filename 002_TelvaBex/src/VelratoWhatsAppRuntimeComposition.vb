@@ -41,7 +41,7 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
             ' later by queue and resource checks, so it can turn false after creation.
             Dim ownerEntitled = CreateOwnerEntitlement(selectedLicense, authenticatedUser)
             Dim currentBarPermission As Func(Of Boolean) = Function() VelratoWhatsAppAccessPolicy.HasCurrentBarPermission(authenticatedUser)
-            Dim access = VelratoWhatsAppCenterPresenter.EvaluateAccess(
+            Dim access = SilaWhatsAppCenterPresenter.EvaluateAccess(
                 authenticatedUser,
                 ownerEntitled(),
                 currentBarPermission())
@@ -55,7 +55,7 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
             Dim sharedBrokerWithoutLocalNumber As Boolean =
                 provider Is Nothing AndAlso tokenSource Is Nothing
             Dim credentialConfigured = If(sharedBrokerWithoutLocalNumber,
-                VelratoCloudBrokerRelayTransport.IsConfigured(),
+                SilaCloudBrokerRelayTransport.IsConfigured(),
                 IsPartnerCredentialConfigured(resolvedTokenSource))
             ' A caller-supplied provider skips the credential requirement. The message text is the
             ' code that ResolveDiagnosticCode looks for in the exception chain.
@@ -65,7 +65,7 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
             End If
             ' Runs after the credential check, so a missing credential fails without changing the
             ' schema. It runs before any repository below reads the WhatsApp tables.
-            VelratoWhatsAppMigrationService.EnsureSchema(connectionString)
+            SilaWhatsAppMigrationService.EnsureSchema(connectionString)
             Dim databaseIdentity = BuildDatabaseIdentity(connectionString)
             Dim deviceFingerprint = BuildDeviceFingerprint(databaseIdentity)
             ' One machine-wide directory per database identity, named by its SHA-256 hex, so
@@ -90,7 +90,7 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
             Dim queueRepository = New SilaWhatsAppQueueRepository(connectionString, queueAuthorization) With {
                 .AccountPhoneSaveAllowed = Function(userId) VelratoWhatsAppAccessPolicy.HasCurrentAccountEditPermission(userId)
             }
-            queueRepository.AiSourceDispatchGuard = AddressOf VelratoAiDocumentSender.CanDispatchSource
+            queueRepository.AiSourceDispatchGuard = AddressOf SilaAiDocumentSender.CanDispatchSource
             ' Enqueue throws when the customer-relations form is unavailable. The dispatch guard
             ' below returns False for the same condition.
             queueRepository.SourceEnqueueGuard = Sub(c, t, request)
@@ -124,7 +124,7 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
                 selectedProvider = provider
             ElseIf sharedBrokerWithoutLocalNumber Then
                 Dim centerRepository As New VelratoWhatsAppCenterRepository(connectionString)
-                selectedProvider = VelratoCloudBrokerRelayTransport.CreateProvider(
+                selectedProvider = SilaCloudBrokerRelayTransport.CreateProvider(
                     SharedHttpClient,
                     Function(sessionId) ConnectedNumberFor(centerRepository, deviceFingerprint, sessionId),
                     sessionKeyStore,
@@ -133,7 +133,7 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
                 Dim wasender As ISilaWhatsAppProvider = New SilaWasenderWhatsAppProvider(SharedHttpClient,
                                                                 resolvedTokenSource,
                                                                 Nothing)
-                selectedProvider = New VelratoCalbeRoProvider(resolvedTokenSource, wasender)
+                selectedProvider = New SilaCalbeRoProvider(resolvedTokenSource, wasender)
             End If
             ' This is Nothing on the legacy licence route.
             resourceAuthorization = CreateResourceAuthorization(selectedProvider, selectedLicense, ownerEntitled)
@@ -178,7 +178,7 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
                                                        selection As SilaLicenseWork,
                                                        entitlement As Func(Of Boolean)) As VelratoWhatsAppResourceAuthorization
         ' Legacy licences get no per-phone resource authorization.
-        If selection.Route = VelratoLicenseRoute.Legacy Then Return Nothing
+        If selection.Route = SilaLicenseRoute.Legacy Then Return Nothing
         ' The outer instance's two phone checks always return False. Real per-phone decisions come
         ' from the instance the factory below builds.
         Return New VelratoWhatsAppResourceAuthorization(
@@ -307,7 +307,7 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
     End Function
 
     Private Shared Function BuildDeviceFingerprint(databaseIdentity As String) As String
-        Return VelratoWhatsAppDeviceIdentity.BuildFingerprint(databaseIdentity, GlobalVariables.MachineSerial)
+        Return SilaWhatsAppDeviceIdentity.BuildFingerprint(databaseIdentity, GlobalVariables.MachineSerial)
     End Function
 
     Private Shared Function ShortHash(value As String) As String
@@ -365,7 +365,7 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
             If TypeOf current Is BadImageFormatException Then Return "WA_VENDOR_RUNTIME_ARCHITECTURE"
             If TypeOf current Is DllNotFoundException OrElse TypeOf current Is TypeInitializationException Then Return "WA_VENDOR_NATIVE_PREREQUISITE_MISSING"
             If TypeOf current Is SqlException Then Return "WA_SCHEMA_OR_DATABASE_ERROR"
-            If TypeOf current Is VelratoWhatsAppProtectedStorageException OrElse
+            If TypeOf current Is SilaWhatsAppProtectedStorageException OrElse
                TypeOf current Is UnauthorizedAccessException OrElse
                TypeOf current Is CryptographicException OrElse
                TypeOf current Is IOException Then Return "WA_PROTECTED_STORAGE_ERROR"

@@ -143,14 +143,14 @@ Public NotInheritable Class VelratoWhatsAppRestrictiveFileSecurityPolicy
     End Function
 
     Private Shared Sub GuardIntrinsic(pathValue As String)
-        Dim guard As New VelratoWhatsAppProtectedPathGuard()
+        Dim guard As New SilaWhatsAppProtectedPathGuard()
         guard.AssertSafe(pathValue)
     End Sub
 
     Public Sub PrepareDirectory(pathValue As String) Implements ISilaWhatsAppFileSecurityPolicy.PrepareDirectory
         GuardIntrinsic(pathValue)
-        Dim validator As New VelratoWhatsAppWindowsProtectedHandleValidator()
-        Using handle = VelratoWhatsAppWindowsProtectedHandleValidator.OpenDirectoryNoFollow(pathValue, True, 1UI)
+        Dim validator As New SilaWhatsAppWindowsProtectedHandleValidator()
+        Using handle = SilaWhatsAppWindowsProtectedHandleValidator.OpenDirectoryNoFollow(pathValue, True, 1UI)
             validator.ValidateDirectory(handle, pathValue, pathValue)
             ' The descriptor goes through the handle that was just validated, so it reaches the
             ' directory that passed the check.
@@ -166,10 +166,10 @@ Public NotInheritable Class VelratoWhatsAppRestrictiveFileSecurityPolicy
 
     Public Sub VerifyDirectory(pathValue As String) Implements ISilaWhatsAppFileSecurityPolicy.VerifyDirectory
         GuardIntrinsic(pathValue)
-        Dim validator As New VelratoWhatsAppWindowsProtectedHandleValidator()
+        Dim validator As New SilaWhatsAppWindowsProtectedHandleValidator()
         ' The directory is opened without the create option here, because verification only reads
         ' the list.
-        Using handle = VelratoWhatsAppWindowsProtectedHandleValidator.OpenDirectoryNoFollow(pathValue, False, 1UI)
+        Using handle = SilaWhatsAppWindowsProtectedHandleValidator.OpenDirectoryNoFollow(pathValue, False, 1UI)
             validator.ValidateDirectory(handle, pathValue, pathValue)
             DirectCast(Me, ISilaWhatsAppHandleDirectorySecurityPolicy).Verify(handle)
             validator.ValidateDirectory(handle, pathValue, pathValue)

@@ -104,7 +104,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
             Dim pending As Boolean
             Try
                 pending = _keyStore.GetRecoveryStatus(state.SessionId).Pending
-            Catch ex As VelratoWhatsAppProtectedStorageException
+            Catch ex As SilaWhatsAppProtectedStorageException
                 pending = False
             End Try
             If pending Then Throw New VelratoWhatsAppSessionRecoveryRequiredException()
@@ -703,7 +703,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
                 RequireSameLinkTarget(state, preview)
                 Try
                     _keyStore.Save(preview.SessionId, routingCredential)
-                Catch ex As VelratoWhatsAppProtectedStorageException
+                Catch ex As SilaWhatsAppProtectedStorageException
                 End Try
                 VelratoWhatsAppSessionCredentialSource.Forget(_keyStore, preview.SessionId)
                 Dim metadata = New VelratoWhatsAppSessionDetails() With {

@@ -17,9 +17,9 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministrationFactory
                                                                     Sub(details, expectedRowVersion) centerRepository.UpdateSessionMetadata(deviceFingerprint, details.SessionId, expectedRowVersion, details.PhoneNumber, details.Status, authenticatedUser),
                                                                     New VelratoWhatsAppAdministrationOperationCoordinator(keyStore.ProtectedDirectoryPath, New VelratoWhatsAppRestrictiveFileSecurityPolicy(), databaseIdentity, deviceFingerprint),
                                                                     quiescence,
-                                                                    New VelratoWhatsAppRepositoryWorkerFence(queueRepository),
-                                                                    New VelratoWhatsAppPreparedDeletionStore(queueRepository, deviceFingerprint),
-                                                                    New VelratoWhatsAppRepositoryRecoveryFence(queueRepository),
+                                                                    New SilaWhatsAppRepositoryWorkerFence(queueRepository),
+                                                                    New SilaWhatsAppPreparedDeletionStore(queueRepository, deviceFingerprint),
+                                                                    New SilaWhatsAppRepositoryRecoveryFence(queueRepository),
                                                                     resourceAuthorization) With {
                                                                         .SessionLinker = Function(expectedSessionId, details, expectedRowVersion) centerRepository.LinkSession(deviceFingerprint, expectedSessionId, details, expectedRowVersion, True, authenticatedUser),
                                                                         .OtherBindingCounter = Function(sessionId) centerRepository.CountOtherDevicesBoundTo(deviceFingerprint, sessionId),
@@ -51,11 +51,11 @@ Friend NotInheritable Class VelratoWhatsAppAdministrationOperationCoordinator
             ' failure type whatever the invalid input was.
             _directoryPath = IO.Path.GetFullPath(directoryPath)
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
         _security = security
-        _pathGuard = If(pathGuard, New VelratoWhatsAppProtectedPathGuard())
-        _handleValidator = If(handleValidator, New VelratoWhatsAppWindowsProtectedHandleValidator())
+        _pathGuard = If(pathGuard, New SilaWhatsAppProtectedPathGuard())
+        _handleValidator = If(handleValidator, New SilaWhatsAppWindowsProtectedHandleValidator())
         ' One store instance owns durable directory validation, security,
         ' creation, and surviving lease semantics; never reproduce that authority
         ' inside each publication/deletion operation.
@@ -65,7 +65,7 @@ Friend NotInheritable Class VelratoWhatsAppAdministrationOperationCoordinator
             ' directory get different names and never contend for the same lease.
             _authorityPath = IO.Path.Combine(_directoryPath, "administration-" & StableHash(databaseIdentity & "|" & deviceFingerprint) & ".authority")
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
     End Sub
 
@@ -79,15 +79,15 @@ Friend NotInheritable Class VelratoWhatsAppAdministrationOperationCoordinator
             _pathGuard.AssertSafe(normalized)
             ' A substituted guard runs in addition to the default guard, never instead of it, so
             ' an injected guard cannot loosen the checks.
-            If Not TypeOf _pathGuard Is VelratoWhatsAppProtectedPathGuard Then Call New VelratoWhatsAppProtectedPathGuard().AssertSafe(normalized)
-        Catch e As VelratoWhatsAppProtectedStorageException
+            If Not TypeOf _pathGuard Is SilaWhatsAppProtectedPathGuard Then Call New SilaWhatsAppProtectedPathGuard().AssertSafe(normalized)
+        Catch e As SilaWhatsAppProtectedStorageException
             Throw
-        Catch ex As VelratoWhatsAppSharingViolationException
+        Catch ex As SilaWhatsAppSharingViolationException
             ' Sharing violations pass through unchanged so AcquireAsync can retry them. Every
             ' other failure becomes a non-retried storage failure.
             Throw
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
     End Sub
 
@@ -111,10 +111,10 @@ Friend NotInheritable Class VelratoWhatsAppAdministrationOperationCoordinator
     Private Sub ValidateOpenedHandle(stream As IO.FileStream, intendedPath As String)
         Try
             _handleValidator.Validate(stream.SafeFileHandle, IO.Path.GetFullPath(intendedPath), _directoryPath)
-        Catch ex As VelratoWhatsAppProtectedStorageException
+        Catch ex As SilaWhatsAppProtectedStorageException
             Throw
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
     End Sub
 
@@ -138,7 +138,7 @@ Friend NotInheritable Class VelratoWhatsAppAdministrationOperationCoordinator
             End If
         Catch
             ' Any security failure becomes a storage failure, which AcquireAsync does not retry.
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
     End Sub
 
@@ -161,7 +161,7 @@ Friend NotInheritable Class VelratoWhatsAppAdministrationOperationCoordinator
                 Dim handleSecurity = TryCast(_security, ISilaWhatsAppHandleDirectorySecurityPolicy)
                 Dim descriptor = If(handleSecurity Is Nothing, Nothing, handleSecurity.CreateFileSecurityDescriptor())
                 Dim created As Boolean
-                Dim stream = VelratoWhatsAppWindowsProtectedHandleValidator.OpenAuthority(_authorityPath, 0UI, descriptor, created)
+                Dim stream = SilaWhatsAppWindowsProtectedHandleValidator.OpenAuthority(_authorityPath, 0UI, descriptor, created)
                 Try
                     ' The creation hook fires only when this call created the file, never when it
                     ' opened an existing one.
@@ -173,11 +173,11 @@ Friend NotInheritable Class VelratoWhatsAppAdministrationOperationCoordinator
                     ValidateOpenedHandle(stream, _authorityPath)
                     ' The directory authority is promoted and then revalidated only after the file
                     ' is secured. A failure here still releases both handles.
-                    directoryAuthority.PromoteFinalForChildMutation(New VelratoWhatsAppWindowsProtectedHandleValidator(), IO.Path.GetPathRoot(_directoryPath), False)
-                    directoryAuthority.Revalidate(New VelratoWhatsAppWindowsProtectedHandleValidator(), IO.Path.GetPathRoot(_directoryPath))
+                    directoryAuthority.PromoteFinalForChildMutation(New SilaWhatsAppWindowsProtectedHandleValidator(), IO.Path.GetPathRoot(_directoryPath), False)
+                    directoryAuthority.Revalidate(New SilaWhatsAppWindowsProtectedHandleValidator(), IO.Path.GetPathRoot(_directoryPath))
                     ' The lease owns both the stream and the directory authority. Disposing it
                     ' releases both.
-                    Return New VelratoWhatsAppProtectedLease(New VelratoWhatsAppCompositeLease(stream, directoryAuthority))
+                    Return New SilaWhatsAppProtectedLease(New SilaWhatsAppCompositeLease(stream, directoryAuthority))
                 Catch
                     Try
                         stream.Dispose()
@@ -185,22 +185,22 @@ Friend NotInheritable Class VelratoWhatsAppAdministrationOperationCoordinator
                     End Try
                     Throw
                 End Try
-            Catch e As VelratoWhatsAppProtectedStorageException
+            Catch e As SilaWhatsAppProtectedStorageException
                 If directoryAuthority IsNot Nothing Then directoryAuthority.Dispose()
                 Throw
-            Catch ex As VelratoWhatsAppSharingViolationException
+            Catch ex As SilaWhatsAppSharingViolationException
                 If directoryAuthority IsNot Nothing Then directoryAuthority.Dispose()
                 ' Contention is retried about every 25 ms. After 30 seconds in total, roughly 1200
                 ' attempts at most, it turns into a timeout.
                 If started.Elapsed >= TimeSpan.FromSeconds(30) Then Throw New TimeoutException("WA_ADMINISTRATION_LEASE_TIMEOUT")
             Catch ex As UnauthorizedAccessException
                 If directoryAuthority IsNot Nothing Then directoryAuthority.Dispose()
-                Throw New VelratoWhatsAppProtectedStorageException()
+                Throw New SilaWhatsAppProtectedStorageException()
             Catch
                 If directoryAuthority IsNot Nothing Then directoryAuthority.Dispose()
                 ' Any other failure, including access denial, is reported as a storage failure and
                 ' not retried.
-                Throw New VelratoWhatsAppProtectedStorageException()
+                Throw New SilaWhatsAppProtectedStorageException()
             End Try
             ' The delay honours cancellation, so a cancelled wait throws instead of starting
             ' another attempt.

@@ -26,7 +26,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionCredentialSource
             ' Canonical terminal authority outranks any derived token; overlays
             ' must replay failed/original history, never resurrect routing.
             Throw
-        Catch ex As VelratoWhatsAppProtectedStorageException When routing IsNot Nothing
+        Catch ex As SilaWhatsAppProtectedStorageException When routing IsNot Nothing
             ' Local Protected Storage is allowed to be absent or unavailable
             ' without revoking a still-bound session when the routing provider
             ' can derive the token.

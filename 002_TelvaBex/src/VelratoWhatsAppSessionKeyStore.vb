@@ -42,7 +42,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
         companyDatabaseIdentity As String,
         deviceFingerprint As String,
         Optional fileSecurityPolicy As ISilaWhatsAppFileSecurityPolicy = Nothing)
-        Me.New(directoryPath, protector, companyDatabaseIdentity, deviceFingerprint, fileSecurityPolicy, New VelratoWhatsAppProtectedPathGuard(), New VelratoWhatsAppWindowsProtectedHandleValidator())
+        Me.New(directoryPath, protector, companyDatabaseIdentity, deviceFingerprint, fileSecurityPolicy, New SilaWhatsAppProtectedPathGuard(), New SilaWhatsAppWindowsProtectedHandleValidator())
     End Sub
 
     Friend Sub New(
@@ -52,7 +52,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
         deviceFingerprint As String,
         fileSecurityPolicy As ISilaWhatsAppFileSecurityPolicy,
         pathGuard As ISilaWhatsAppProtectedPathGuard)
-        Me.New(directoryPath, protector, companyDatabaseIdentity, deviceFingerprint, fileSecurityPolicy, pathGuard, New VelratoWhatsAppWindowsProtectedHandleValidator())
+        Me.New(directoryPath, protector, companyDatabaseIdentity, deviceFingerprint, fileSecurityPolicy, pathGuard, New SilaWhatsAppWindowsProtectedHandleValidator())
     End Sub
 
     Friend Sub New(
@@ -82,7 +82,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
             ' argument error.
             _directoryPath = Path.GetFullPath(directoryPath)
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
         _protector = protector
         ' A missing policy falls back to the restrictive default.
@@ -123,7 +123,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
             ' the disk unchanged.
             protectedPayload = _protector.Protect(Encoding.UTF8.GetBytes(JsonConvert.SerializeObject(envelope)), _entropy)
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
         ' Temp and backup names carry fresh GUIDs, so leftovers from an interrupted save never
         ' collide with a later one.
@@ -190,7 +190,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                 Throw New InvalidDataException("Protected WhatsApp session key is invalid for this device or database.")
             End If
             Return envelope.ApiKey
-        Catch ex As VelratoWhatsAppProtectedStorageException
+        Catch ex As SilaWhatsAppProtectedStorageException
             Throw
         Catch ex As Exception When TypeOf ex Is System.Security.Cryptography.CryptographicException OrElse
                                    TypeOf ex Is JsonException OrElse
@@ -201,7 +201,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                                    TypeOf ex Is System.Security.SecurityException
             ' Expected read, decrypt and parse failures are collapsed into one storage exception.
             ' Any other exception type propagates unchanged.
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
     End Function
 
@@ -237,15 +237,15 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
             Try
                 verifiedKey = LoadCore(target, sessionId)
                 If Not String.Equals(verifiedKey, newKey.Trim(), StringComparison.Ordinal) Then
-                    Throw New VelratoWhatsAppProtectedStorageException()
+                    Throw New SilaWhatsAppProtectedStorageException()
                 End If
             Catch ex As Exception
                 Try
                     SaveCore(target, sessionId, currentKey)
                 Catch
-                    Throw New VelratoWhatsAppProtectedStorageException()
+                    Throw New SilaWhatsAppProtectedStorageException()
                 End Try
-                Throw New VelratoWhatsAppProtectedStorageException()
+                Throw New SilaWhatsAppProtectedStorageException()
             End Try
             Return True
         End Using
@@ -357,7 +357,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
             Try
                 Dim verifiedKey = LoadCore(target, sessionId)
                 If Not String.Equals(verifiedKey, envelope.CandidateKey, StringComparison.Ordinal) Then
-                    Throw New VelratoWhatsAppProtectedStorageException()
+                    Throw New SilaWhatsAppProtectedStorageException()
                 End If
             Catch ex As Exception
                 ' The old key is restored only when this call wrote the candidate. A candidate
@@ -366,10 +366,10 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                     Try
                         SaveCore(target, sessionId, envelope.ExpectedOldKey)
                     Catch
-                        Throw New VelratoWhatsAppProtectedStorageException()
+                        Throw New SilaWhatsAppProtectedStorageException()
                     End Try
                 End If
-                Throw New VelratoWhatsAppProtectedStorageException()
+                Throw New SilaWhatsAppProtectedStorageException()
             End Try
             InjectBoundary("primary-verified")
             ' The marker moves to CommittedPendingClear before deletion. A crash between the two
@@ -514,7 +514,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
             ' The file is created with its security descriptor. Handle validation, policy apply
             ' and verify all happen before any secret byte is written, and Flush(True) pushes the
             ' bytes through the OS cache before the rename.
-            Using stream = VelratoWhatsAppWindowsProtectedHandleValidator.CreateProtectedFile(pathValue, descriptor)
+            Using stream = SilaWhatsAppWindowsProtectedHandleValidator.CreateProtectedFile(pathValue, descriptor)
                 Dim creationBoundary = TestCreationBoundary
                 If creationBoundary IsNot Nothing Then creationBoundary("temporary", pathValue)
                 ValidateOpenedHandle(stream, pathValue)
@@ -524,10 +524,10 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                 stream.Write(payload, 0, payload.Length)
                 stream.Flush(True)
             End Using
-        Catch ex As VelratoWhatsAppProtectedStorageException
+        Catch ex As SilaWhatsAppProtectedStorageException
             Throw
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
     End Sub
 
@@ -543,7 +543,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                 Return "Local\VelratoWhatsAppSessionKey." & BitConverter.ToString(hash).Replace("-", String.Empty)
             End Using
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
     End Function
 
@@ -620,7 +620,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                 Dim directorySecurityPolicy = TryCast(_fileSecurityPolicy, ISilaWhatsAppHandleDirectorySecurityPolicy)
                 Dim descriptor = If(directorySecurityPolicy Is Nothing, Nothing, directorySecurityPolicy.CreateFileSecurityDescriptor())
                 Dim created As Boolean
-                Dim stream = VelratoWhatsAppWindowsProtectedHandleValidator.OpenAuthority(authorityPath, 0UI, descriptor, created)
+                Dim stream = SilaWhatsAppWindowsProtectedHandleValidator.OpenAuthority(authorityPath, 0UI, descriptor, created)
                 Try
                     If created Then
                         Dim creationBoundary = TestCreationBoundary
@@ -633,20 +633,20 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                     ' The final directory handle is promoted and the whole chain revalidated only
                     ' after the authority file passed its own checks. A failure here still closes
                     ' the stream in the inner Catch.
-                    directoryChain.PromoteFinalForChildMutation(New VelratoWhatsAppWindowsProtectedHandleValidator(), Path.GetPathRoot(_directoryPath), False)
-                    directoryChain.Revalidate(New VelratoWhatsAppWindowsProtectedHandleValidator(), Path.GetPathRoot(_directoryPath))
+                    directoryChain.PromoteFinalForChildMutation(New SilaWhatsAppWindowsProtectedHandleValidator(), Path.GetPathRoot(_directoryPath), False)
+                    directoryChain.Revalidate(New SilaWhatsAppWindowsProtectedHandleValidator(), Path.GetPathRoot(_directoryPath))
                     ' Disposing the returned lease releases both the authority handle and the
                     ' directory chain. Until then the directory cannot be swapped underneath the
                     ' operation.
-                    Return New VelratoWhatsAppProtectedLease(New VelratoWhatsAppCompositeLease(stream, directoryChain))
+                    Return New SilaWhatsAppProtectedLease(New SilaWhatsAppCompositeLease(stream, directoryChain))
                 Catch
                     Try : stream.Dispose() : Catch : End Try
                     Throw
                 End Try
-            Catch ex As VelratoWhatsAppProtectedStorageException
+            Catch ex As SilaWhatsAppProtectedStorageException
                 If directoryChain IsNot Nothing Then directoryChain.Dispose()
                 Throw
-            Catch ex As VelratoWhatsAppSharingViolationException
+            Catch ex As SilaWhatsAppSharingViolationException
                 If directoryChain IsNot Nothing Then directoryChain.Dispose()
                 directoryChain = Nothing
                 If timeout.Elapsed >= TimeSpan.FromSeconds(30) Then
@@ -655,10 +655,10 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                 Thread.Sleep(20)
             Catch ex As UnauthorizedAccessException
                 If directoryChain IsNot Nothing Then directoryChain.Dispose()
-                Throw New VelratoWhatsAppProtectedStorageException()
+                Throw New SilaWhatsAppProtectedStorageException()
             Catch ex As Exception
                 If directoryChain IsNot Nothing Then directoryChain.Dispose()
-                Throw New VelratoWhatsAppProtectedStorageException()
+                Throw New SilaWhatsAppProtectedStorageException()
             End Try
         Loop
     End Function
@@ -676,7 +676,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
         If ServiceMayNotCreateDirectory() Then enforceDirectorySecurity = False
         Dim [handles] As New List(Of Microsoft.Win32.SafeHandles.SafeFileHandle)()
         Dim paths As New List(Of String)()
-        Dim directoryValidator As New VelratoWhatsAppWindowsProtectedHandleValidator()
+        Dim directoryValidator As New SilaWhatsAppWindowsProtectedHandleValidator()
         Dim failureStage = "ROOT"
         Try
             Dim fullDirectory = Path.GetFullPath(_directoryPath).TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar)
@@ -687,7 +687,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                 Throw New UnauthorizedAccessException()
             End If
             Dim currentPath = root.TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar) & Path.DirectorySeparatorChar
-            Dim rootHandle = VelratoWhatsAppWindowsProtectedHandleValidator.OpenDirectoryNoFollow(currentPath, False, 1UI)
+            Dim rootHandle = SilaWhatsAppWindowsProtectedHandleValidator.OpenDirectoryNoFollow(currentPath, False, 1UI)
             [handles].Add(rootHandle)
             paths.Add(currentPath)
             directoryValidator.ValidateDirectory(rootHandle, currentPath, root)
@@ -698,7 +698,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                 failureStage = If(isFinalDirectory, "FINAL", "PARENT")
                 Dim handle As Microsoft.Win32.SafeHandles.SafeFileHandle = Nothing
                 Try
-                    handle = VelratoWhatsAppWindowsProtectedHandleValidator.OpenDirectoryNoFollow(
+                    handle = SilaWhatsAppWindowsProtectedHandleValidator.OpenDirectoryNoFollow(
                         currentPath,
                         isFinalDirectory AndAlso enforceDirectorySecurity AndAlso TypeOf _fileSecurityPolicy Is ISilaWhatsAppHandleDirectorySecurityPolicy,
                         If(isFinalDirectory, finalShareMode, 1UI))
@@ -720,7 +720,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                     Dim descriptor = If(directoryPolicy Is Nothing, Nothing, If(isFinalDirectory, directoryPolicy.CreateDirectorySecurityDescriptor(), directoryPolicy.CreateSharedDirectorySecurityDescriptor()))
                     Dim created As Boolean = True
                     Try
-                        VelratoWhatsAppWindowsProtectedHandleValidator.CreateProtectedDirectory(currentPath, descriptor)
+                        SilaWhatsAppWindowsProtectedHandleValidator.CreateProtectedDirectory(currentPath, descriptor)
                     Catch existsEx As ComponentModel.Win32Exception When existsEx.NativeErrorCode = 183
                         ' Error 183 means another creator won the race. The existing directory is
                         ' opened and validated like any other.
@@ -732,7 +732,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                     End If
                     Dim directoryBoundary = TestDirectoryBoundary
                     If directoryBoundary IsNot Nothing Then directoryBoundary("final-directory-created-before-open")
-                    handle = VelratoWhatsAppWindowsProtectedHandleValidator.OpenDirectoryNoFollow(
+                    handle = SilaWhatsAppWindowsProtectedHandleValidator.OpenDirectoryNoFollow(
                         currentPath,
                         isFinalDirectory AndAlso enforceDirectorySecurity AndAlso TypeOf _fileSecurityPolicy Is ISilaWhatsAppHandleDirectorySecurityPolicy,
                         If(isFinalDirectory, finalShareMode, 1UI))
@@ -751,7 +751,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                         repaired = False
                     End Try
                     If Not repaired Then Throw
-                    handle = VelratoWhatsAppWindowsProtectedHandleValidator.OpenDirectoryNoFollow(
+                    handle = SilaWhatsAppWindowsProtectedHandleValidator.OpenDirectoryNoFollow(
                         currentPath,
                         isFinalDirectory AndAlso enforceDirectorySecurity AndAlso TypeOf _fileSecurityPolicy Is ISilaWhatsAppHandleDirectorySecurityPolicy,
                         If(isFinalDirectory, finalShareMode, 1UI))
@@ -780,7 +780,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                 chain.Dispose()
                 Throw
             End Try
-        Catch ex As VelratoWhatsAppProtectedStorageException
+        Catch ex As SilaWhatsAppProtectedStorageException
             For i = [handles].Count - 1 To 0 Step -1
                 Try : [handles](i).Dispose() : Catch : End Try
             Next
@@ -791,7 +791,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
             Next
             ' Example message: a denied open of the final directory gives
             ' "WA_KEY_FOLDER_FINAL_WIN32_5".
-            Throw New VelratoWhatsAppProtectedStorageException(DescribeFolderFailure(failureStage, ex))
+            Throw New SilaWhatsAppProtectedStorageException(DescribeFolderFailure(failureStage, ex))
         End Try
     End Function
 
@@ -800,7 +800,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
         Dim win32Failure = TryCast(failure, ComponentModel.Win32Exception)
         If win32Failure IsNot Nothing Then
             classification = "WIN32_" & win32Failure.NativeErrorCode.ToString(Globalization.CultureInfo.InvariantCulture)
-        ElseIf TypeOf failure Is VelratoWhatsAppSharingViolationException Then
+        ElseIf TypeOf failure Is SilaWhatsAppSharingViolationException Then
             classification = "SHARING"
         ElseIf TypeOf failure Is UnauthorizedAccessException Then
             classification = "UNSAFE"
@@ -873,7 +873,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
         ' and any other failure, such as not found, counts as enterable.
         If attributes <> UInteger.MaxValue AndAlso (attributes And &H400UI) <> 0UI Then Return False
         Try
-            Using handle = VelratoWhatsAppWindowsProtectedHandleValidator.OpenDirectoryNoFollow(pathValue, False, 7UI)
+            Using handle = SilaWhatsAppWindowsProtectedHandleValidator.OpenDirectoryNoFollow(pathValue, False, 7UI)
             End Using
             Return True
         Catch ex As ComponentModel.Win32Exception When ex.NativeErrorCode = 5
@@ -897,7 +897,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
             Return False
         End If
         Try
-            Using handle = VelratoWhatsAppWindowsProtectedHandleValidator.OpenDirectoryNoFollow(pathValue, True, 7UI)
+            Using handle = SilaWhatsAppWindowsProtectedHandleValidator.OpenDirectoryNoFollow(pathValue, True, 7UI)
             End Using
             Return True
         Catch ex As ComponentModel.Win32Exception When ex.NativeErrorCode = 5
@@ -1016,7 +1016,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
         Try
             protectedPayload = _protector.Protect(Encoding.UTF8.GetBytes(JsonConvert.SerializeObject(envelope)), _entropy)
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
         Dim temp = rotationPath & "." & Guid.NewGuid().ToString("N") & ".tmp"
         Dim backup = rotationPath & "." & Guid.NewGuid().ToString("N") & ".bak"
@@ -1038,7 +1038,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
             ' before the backup is dropped.
             Dim promoted = ReadRotationCore(rotationPath, envelope.SessionId)
             If promoted Is Nothing OrElse promoted.OperationId <> envelope.OperationId OrElse promoted.State <> envelope.State Then
-                Throw New VelratoWhatsAppProtectedStorageException()
+                Throw New SilaWhatsAppProtectedStorageException()
             End If
             DeleteSafe(backup)
         Catch
@@ -1069,10 +1069,10 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                 Throw New InvalidDataException("Protected WhatsApp rotation envelope is invalid.")
             End If
             Return envelope
-        Catch ex As VelratoWhatsAppProtectedStorageException
+        Catch ex As SilaWhatsAppProtectedStorageException
             Throw
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
     End Function
 
@@ -1107,7 +1107,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
             Using authority = AcquirePathAuthority(target)
                 If ReadRotationCore(rotationPath, candidate) IsNot Nothing Then
                     If sessionId IsNot Nothing AndAlso Not String.Equals(sessionId, candidate, StringComparison.Ordinal) Then
-                        Throw New VelratoWhatsAppProtectedStorageException()
+                        Throw New SilaWhatsAppProtectedStorageException()
                     End If
                     sessionId = candidate
                 End If
@@ -1143,17 +1143,17 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
             _pathGuard.AssertSafe(resolvedPath)
             ' A substituted guard can add checks but never replaces the default one, which always
             ' runs as well.
-            If Not TypeOf _pathGuard Is VelratoWhatsAppProtectedPathGuard Then
-                Call New VelratoWhatsAppProtectedPathGuard().AssertSafe(resolvedPath)
+            If Not TypeOf _pathGuard Is SilaWhatsAppProtectedPathGuard Then
+                Call New SilaWhatsAppProtectedPathGuard().AssertSafe(resolvedPath)
             End If
-        Catch ex As VelratoWhatsAppProtectedStorageException
+        Catch ex As SilaWhatsAppProtectedStorageException
             Throw
-        Catch ex As VelratoWhatsAppSharingViolationException
+        Catch ex As SilaWhatsAppSharingViolationException
             ' Sharing violations pass through unwrapped so AcquirePathAuthority can tell
             ' contention, which it retries, from refusal, which it does not.
             Throw
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
     End Sub
 
@@ -1161,10 +1161,10 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
         Try
             Using directoryChain = AcquireProtectedDirectoryChain(False)
                 If directoryChain Is Nothing Then Throw New UnauthorizedAccessException()
-                directoryChain.Revalidate(New VelratoWhatsAppWindowsProtectedHandleValidator(), Path.GetPathRoot(_directoryPath))
+                directoryChain.Revalidate(New SilaWhatsAppWindowsProtectedHandleValidator(), Path.GetPathRoot(_directoryPath))
             End Using
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
     End Sub
 
@@ -1172,53 +1172,53 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
         Try
             Using directoryChain = AcquireProtectedDirectoryChain(False)
                 If directoryChain Is Nothing Then Throw New UnauthorizedAccessException()
-                directoryChain.Revalidate(New VelratoWhatsAppWindowsProtectedHandleValidator(), Path.GetPathRoot(_directoryPath))
+                directoryChain.Revalidate(New SilaWhatsAppWindowsProtectedHandleValidator(), Path.GetPathRoot(_directoryPath))
             End Using
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
     End Sub
 
     Private Sub ApplySafe(pathValue As String)
         GuardPath(pathValue)
         Try
-            Using stream = VelratoWhatsAppWindowsProtectedHandleValidator.OpenForMutationNoFollow(pathValue)
+            Using stream = SilaWhatsAppWindowsProtectedHandleValidator.OpenForMutationNoFollow(pathValue)
                 If stream Is Nothing Then Throw New UnauthorizedAccessException()
                 ValidateOpenedHandle(stream, pathValue)
                 ApplyOpenedSecurity(stream, pathValue)
                 ValidateOpenedHandle(stream, pathValue)
             End Using
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
     End Sub
 
     Private Sub VerifySafe(pathValue As String)
         GuardPath(pathValue)
         Try
-            Using stream = VelratoWhatsAppWindowsProtectedHandleValidator.OpenForMutationNoFollow(pathValue)
+            Using stream = SilaWhatsAppWindowsProtectedHandleValidator.OpenForMutationNoFollow(pathValue)
                 If stream Is Nothing Then Throw New UnauthorizedAccessException()
                 ValidateOpenedHandle(stream, pathValue)
                 VerifyOpenedSecurity(stream, pathValue)
                 ValidateOpenedHandle(stream, pathValue)
             End Using
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
     End Sub
 
     Private Function FileExistsSafe(pathValue As String) As Boolean
         GuardPath(pathValue)
         Try
-            Using stream = VelratoWhatsAppWindowsProtectedHandleValidator.OpenExistingNoFollow(pathValue)
+            Using stream = SilaWhatsAppWindowsProtectedHandleValidator.OpenExistingNoFollow(pathValue)
                 If stream Is Nothing Then Return False
                 ValidateOpenedHandle(stream, pathValue)
                 Return True
             End Using
-        Catch ex As VelratoWhatsAppProtectedStorageException
+        Catch ex As SilaWhatsAppProtectedStorageException
             Throw
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
     End Function
 
@@ -1231,8 +1231,8 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
             ' held.
             Using directoryChain = AcquireProtectedDirectoryChain(False, 3UI, False)
                 If directoryChain Is Nothing Then Return
-                directoryChain.Revalidate(New VelratoWhatsAppWindowsProtectedHandleValidator(), Path.GetPathRoot(_directoryPath))
-                Using stream = VelratoWhatsAppWindowsProtectedHandleValidator.OpenForMutationNoFollow(pathValue)
+                directoryChain.Revalidate(New SilaWhatsAppWindowsProtectedHandleValidator(), Path.GetPathRoot(_directoryPath))
+                Using stream = SilaWhatsAppWindowsProtectedHandleValidator.OpenForMutationNoFollow(pathValue)
                     ' A missing file is not an error. Save's Finally and the backup cleanup rely
                     ' on deleting an already-renamed or never-created name being a no-op.
                     If stream Is Nothing Then Return
@@ -1245,10 +1245,10 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                         Throw New ComponentModel.Win32Exception(Runtime.InteropServices.Marshal.GetLastWin32Error())
                     End If
                 End Using
-                directoryChain.Revalidate(New VelratoWhatsAppWindowsProtectedHandleValidator(), Path.GetPathRoot(_directoryPath))
+                directoryChain.Revalidate(New SilaWhatsAppWindowsProtectedHandleValidator(), Path.GetPathRoot(_directoryPath))
             End Using
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
     End Sub
 
@@ -1259,16 +1259,16 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
         Try
             Dim boundary = TestFileOperationBoundary
             If boundary IsNot Nothing Then boundary("move", sourcePath, destinationPath)
-            If Not FileExistsSafe(sourcePath) Then Throw New VelratoWhatsAppProtectedStorageException()
+            If Not FileExistsSafe(sourcePath) Then Throw New SilaWhatsAppProtectedStorageException()
             RenameOpenedFileWithContentionRetry(sourcePath, destinationPath, False, published)
         Catch
             ' A move that reached publication but failed later removes the new file, so no
             ' half-verified key is left behind.
             If published Then DeleteSafe(destinationPath)
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
         GuardPath(destinationPath)
-        If Not FileExistsSafe(destinationPath) Then Throw New VelratoWhatsAppProtectedStorageException()
+        If Not FileExistsSafe(destinationPath) Then Throw New SilaWhatsAppProtectedStorageException()
     End Sub
 
     Private Sub ReplaceSafe(sourcePath As String, destinationPath As String, backupPath As String)
@@ -1279,7 +1279,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
         Try
             Dim boundary = TestFileOperationBoundary
             If boundary IsNot Nothing Then boundary("replace", sourcePath, destinationPath)
-            If Not FileExistsSafe(sourcePath) OrElse Not FileExistsSafe(destinationPath) Then Throw New VelratoWhatsAppProtectedStorageException()
+            If Not FileExistsSafe(sourcePath) OrElse Not FileExistsSafe(destinationPath) Then Throw New SilaWhatsAppProtectedStorageException()
             ' The backup is a byte copy into a new protected file rather than a rename, so the
             ' live key stays at its name until the replacing rename.
             CreateEmptyProtectedTemporary(backupPath, ReadAllBytesSafe(destinationPath))
@@ -1296,18 +1296,18 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                 Throw
             End Try
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
         GuardPath(destinationPath)
         GuardPath(backupPath)
     End Sub
 
     Private Sub RenameOpenedFileRelativeToRoot(sourcePath As String, destinationPath As String, replaceExisting As Boolean, ByRef published As Boolean)
-        Dim validator As New VelratoWhatsAppWindowsProtectedHandleValidator()
+        Dim validator As New SilaWhatsAppWindowsProtectedHandleValidator()
         Using directoryChain = AcquireProtectedDirectoryChain(False, 3UI, False)
             If directoryChain Is Nothing Then Throw New UnauthorizedAccessException()
             directoryChain.Revalidate(validator, Path.GetPathRoot(_directoryPath))
-            Using stream = VelratoWhatsAppWindowsProtectedHandleValidator.OpenForMutationNoFollow(sourcePath)
+            Using stream = SilaWhatsAppWindowsProtectedHandleValidator.OpenForMutationNoFollow(sourcePath)
                 If stream Is Nothing Then Throw New UnauthorizedAccessException()
                 ValidateOpenedHandle(stream, sourcePath)
                 ' The file identity is taken before the rename and compared with whatever opens at
@@ -1367,7 +1367,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                         descriptorPolicy.Verify(stream)
                     End If
                     ValidateOpenedHandle(stream, destinationFullPath)
-                    Using destinationHandle = VelratoWhatsAppWindowsProtectedHandleValidator.OpenExistingNoFollow(destinationFullPath)
+                    Using destinationHandle = SilaWhatsAppWindowsProtectedHandleValidator.OpenExistingNoFollow(destinationFullPath)
                         If destinationHandle Is Nothing Then Throw New UnauthorizedAccessException()
                         ValidateOpenedHandle(destinationHandle, destinationFullPath)
                         If Not String.Equals(identity, validator.CaptureIdentity(destinationHandle.SafeFileHandle), StringComparison.Ordinal) Then Throw New UnauthorizedAccessException()
@@ -1421,10 +1421,10 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                 ValidateOpenedHandle(stream, pathValue)
                 Return bytes
             End Using
-        Catch ex As VelratoWhatsAppProtectedStorageException
+        Catch ex As SilaWhatsAppProtectedStorageException
             Throw
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
     End Function
 
@@ -1437,7 +1437,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
         Try
             Using directoryChain = AcquireProtectedDirectoryChain(False)
                 If directoryChain Is Nothing Then Return Array.Empty(Of String)()
-                Dim directoryValidator As New VelratoWhatsAppWindowsProtectedHandleValidator()
+                Dim directoryValidator As New SilaWhatsAppWindowsProtectedHandleValidator()
                 directoryChain.Revalidate(directoryValidator, Path.GetPathRoot(_directoryPath))
                 Dim candidates = EnumerateFileSystemEntriesNoFollow(pattern)
                 directoryChain.Revalidate(directoryValidator, Path.GetPathRoot(_directoryPath))
@@ -1446,18 +1446,18 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                     If boundary IsNot Nothing Then boundary("enumerate-entry-before-open", candidate, _directoryPath)
                     directoryChain.Revalidate(directoryValidator, Path.GetPathRoot(_directoryPath))
                     GuardPath(candidate)
-                    Using stream = VelratoWhatsAppWindowsProtectedHandleValidator.OpenExistingNoFollow(candidate)
-                        If stream Is Nothing Then Throw New VelratoWhatsAppProtectedStorageException()
+                    Using stream = SilaWhatsAppWindowsProtectedHandleValidator.OpenExistingNoFollow(candidate)
+                        If stream Is Nothing Then Throw New SilaWhatsAppProtectedStorageException()
                         ValidateOpenedHandle(stream, candidate)
                     End Using
                 Next
                 directoryChain.Revalidate(directoryValidator, Path.GetPathRoot(_directoryPath))
                 Return candidates
             End Using
-        Catch ex As VelratoWhatsAppProtectedStorageException
+        Catch ex As SilaWhatsAppProtectedStorageException
             Throw
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
     End Function
 
@@ -1502,7 +1502,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
             Try
                 RenameOpenedFileWithContentionRetry(backup, target, True, published)
             Catch
-                Throw New VelratoWhatsAppProtectedStorageException()
+                Throw New SilaWhatsAppProtectedStorageException()
             End Try
             GuardPath(target)
         ElseIf Not hadTarget AndAlso FileExistsSafe(target) Then
@@ -1531,10 +1531,10 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
     Private Sub ValidateOpenedHandle(stream As FileStream, intendedPath As String)
         Try
             _handleValidator.Validate(stream.SafeFileHandle, Path.GetFullPath(intendedPath), _directoryPath)
-        Catch ex As VelratoWhatsAppProtectedStorageException
+        Catch ex As SilaWhatsAppProtectedStorageException
             Throw
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
     End Sub
 
@@ -1550,7 +1550,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                 _fileSecurityPolicy.Apply(intendedPath)
             End If
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
     End Sub
 
@@ -1563,7 +1563,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                 _fileSecurityPolicy.Verify(intendedPath)
             End If
         Catch
-            Throw New VelratoWhatsAppProtectedStorageException()
+            Throw New SilaWhatsAppProtectedStorageException()
         End Try
     End Sub
 

@@ -196,7 +196,7 @@ Public NotInheritable Class VelratoWorkOrderCardService
     Public Shared Function NextNumber(c As SqlClient.SqlConnection,
                                      tx As SqlClient.SqlTransaction,
                                      workOrderId As Long) As String
-        Dim n As String = VelratoBranchNumbering.FamilyNumber(c, tx, "WO",
+        Dim n As String = SilaBranchNumbering.FamilyNumber(c, tx, "WO",
             Function() TelvaBexModule.GetNextSerial(If(Convert.ToString(VelratoStoreRepository.Scalar(c, tx,
                 "SELECT TOP(1) DocumentNo FROM dbo.TblGarmetraAmal WITH(UPDLOCK,HOLDLOCK) WHERE DocumentType=7777 AND GarmetraAmalID<>@x ORDER BY GarmetraAmalID DESC", "@x", workOrderId), Inv), String.Empty)),
             "SELECT TOP(300) DocumentNo FROM dbo.TblGarmetraAmal WHERE DocumentType=7777 AND GarmetraAmalID<>@x ORDER BY GarmetraAmalID DESC",
@@ -241,7 +241,7 @@ Public NotInheritable Class VelratoWorkOrderCardService
 
         ' Only numbers typed by the client are passed to NoteArrived. Generated numbers are not.
         If no <> "" AndAlso Not String.IsNullOrWhiteSpace(printedNumber) Then
-            VelratoBranchNumbering.NoteArrived(c, tx, 0, "WO", no)
+            SilaBranchNumbering.NoteArrived(c, tx, 0, "WO", no)
         End If
         result.DocumentNo = no
 

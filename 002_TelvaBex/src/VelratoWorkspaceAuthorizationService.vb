@@ -87,7 +87,7 @@ Public NotInheritable Class VelratoWorkspaceAuthorizationService
         result.Profile = If(profile, New SilaWorkspaceDashboardPermissionProfile())
         result.ModuleKey = If(moduleDefinition?.Key, String.Empty)
         result.Scope = CaptureDataScope()
-        result.IsAdministrator = VelratoWorkspaceEffectiveAccessPolicy.IsAdministrator(result.Scope.UserNo)
+        result.IsAdministrator = SilaWorkspaceEffectiveAccessPolicy.IsAdministrator(result.Scope.UserNo)
 
         If moduleDefinition IsNot Nothing AndAlso moduleDefinition.Groups IsNot Nothing Then
             For Each candidate In moduleDefinition.Groups _

@@ -192,7 +192,7 @@ Public NotInheritable Class VelratoWorkspaceIdleAutoLoadCoordinator
                 Return False
             End If
         End SyncLock
-        If Not VelratoWorkspaceActiveLoadScheduler.IsActiveModule(request.ModuleKey) Then
+        If Not SilaWorkspaceActiveLoadScheduler.IsActiveModule(request.ModuleKey) Then
             Return False
         End If
         Return request.CanExecute Is Nothing OrElse request.CanExecute.Invoke()
@@ -215,7 +215,7 @@ Public NotInheritable Class VelratoWorkspaceIdleAutoLoadCoordinator
                 Return False
             End If
         End SyncLock
-        If Not VelratoWorkspaceActiveLoadScheduler.IsActiveModule(request.ModuleKey) Then
+        If Not SilaWorkspaceActiveLoadScheduler.IsActiveModule(request.ModuleKey) Then
             Return False
         End If
         Return request.CanContinue Is Nothing OrElse request.CanContinue.Invoke()

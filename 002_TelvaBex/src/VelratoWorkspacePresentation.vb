@@ -1328,7 +1328,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
         End If
 
         ' A cost-centre restriction applies only when the session returns a positive id.
-        Dim costCentreId = VelratoBranchSession.UserCostCentreFilter()
+        Dim costCentreId = SilaBranchSession.UserCostCentreFilter()
         If costCentreId > 0 Then
             text.Append(" AND ISNULL(").Append(alias_).Append("TreeCostID,0)=").Append(costCentreId.ToString(CultureInfo.InvariantCulture))
         End If
@@ -1352,7 +1352,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
                "workorders.production"}) Then
             text.Append(" AND ISNULL(").Append(alias_).Append("SaveUser,0)=").Append(userId.ToString(CultureInfo.InvariantCulture))
         End If
-        Dim costCentreId = VelratoBranchSession.UserCostCentreFilter()
+        Dim costCentreId = SilaBranchSession.UserCostCentreFilter()
         If costCentreId > 0 Then
             text.Append(" AND ISNULL(").Append(alias_).Append("TreeCostID,0)=").Append(costCentreId.ToString(CultureInfo.InvariantCulture))
         End If
@@ -1518,7 +1518,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
                       branchCondition &
                   " ORDER BY " &
                       If(branchOrder <> "0", branchOrder & ",", "") &
-                      VelratoDocumentTypeNames.DisplayOrderSql("s.DocumentType") & ",s.SheetID"
+                      SilaDocumentTypeNames.DisplayOrderSql("s.DocumentType") & ",s.SheetID"
         ' The cache key carries the user/role identity, the type list, the branch, the permission
         ' stamp and the branch condition. A change in any of these reads fresh data.
         Return Await VelratoReadOnlyDataLoader.GetCachedDataTableAsync(
@@ -1604,22 +1604,22 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
         ' Each section runs as its own load with its own parameter list. The results come back in
         ' argument order, so the loads(0) to loads(5) indexes below depend on this order.
         Dim loads = Await Task.WhenAll(
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "Invoices.Metrics", invoiceMetricsQuery, QueryParameters(context),
                 "تعذر تحميل مؤشرات الفواتير.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "Invoices.PreviousPeriod", previousComparisonQuery, QueryParameters(context),
                 "تعذر تحميل مقارنة الفترة السابقة.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "Invoices.Trend", trendQuery, QueryParameters(context),
                 "تعذر تحميل الرسم البياني للفواتير.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "Invoices.PrimaryAnalysis", accountQuery, QueryParameters(context),
                 "تعذر تحميل تحليل العملاء أو الموردين.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "Invoices.PaymentMethods", paymentMethodsQuery, QueryParameters(context),
                 "تعذر تحميل تحليل وسائل الدفع.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "Invoices.Margin", invoiceMarginQuery, QueryParameters(context),
                 "تعذر تحميل هامش الفواتير.", cancellationToken))
         ' Checked after all loads finish, so a cancelled request never builds or returns a
@@ -1803,7 +1803,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
         ' Otherwise it falls through to the stock-document analysis filtered by the same document
         ' type.
         If context.Mode = VelratoWorkspaceDashboardMode.Manufacturing AndAlso
-           VelratoRuntimeSchemaInspector.HasDatabaseColumn("TblGarmetraAmal", "GarmetraAmalState") Then
+           SilaRuntimeSchemaInspector.HasDatabaseColumn("TblGarmetraAmal", "GarmetraAmalState") Then
             Return Await LoadManufacturingAnalyticsAsync(context, cancellationToken)
         End If
 
@@ -1825,13 +1825,13 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
                          "ORDER BY DocumentCount DESC,AccountName"
 
         Dim loads = Await Task.WhenAll(
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "StockDocuments.Metrics", metricsQuery, QueryParameters(context),
                 "تعذر تحميل مؤشرات المستندات المخزنية.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "StockDocuments.Trend", trendQuery, QueryParameters(context),
                 "تعذر تحميل الرسم البياني للمستندات المخزنية.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "StockDocuments.TopItems", itemsQuery, QueryParameters(context),
                 "تعذر تحميل تحليل الأصناف الأكثر حركة.", cancellationToken))
         Dim metricResult = loads(0)
@@ -1913,13 +1913,13 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
                          "ORDER BY DocumentCount DESC,AccountName"
 
         Dim loads = Await Task.WhenAll(
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "Manufacturing.Metrics", metricsQuery, QueryParameters(context),
                 "تعذر تحميل مؤشرات التصنيع وأوامر العمل.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "Manufacturing.Trend", trendQuery, QueryParameters(context),
                 "تعذر تحميل الرسم البياني للتصنيع.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "Manufacturing.TopItems", itemsQuery, QueryParameters(context),
                 "تعذر تحميل تحليل أصناف التصنيع الأكثر حركة.", cancellationToken))
         Dim metricResult = loads(0)

@@ -77,8 +77,8 @@ Public NotInheritable Class VelratoWorkspaceReferenceCache
             ' load starts a fresh session.
             _sessionKey = String.Empty
         End SyncLock
-        VelratoAccountCardsSchemaCapabilitiesCache.InvalidateAll()
-        VelratoWorkspaceAnalyticsSnapshotCache.InvalidateAll()
+        SilaAccountCardsSchemaCapabilitiesCache.InvalidateAll()
+        SilaWorkspaceAnalyticsSnapshotCache.InvalidateAll()
     End Sub
 
     Private Shared Sub EnsureSession()
@@ -96,8 +96,8 @@ Public NotInheritable Class VelratoWorkspaceReferenceCache
         End SyncLock
 
         If clearCapabilities Then
-            VelratoAccountCardsSchemaCapabilitiesCache.InvalidateAll()
-            VelratoWorkspaceAnalyticsSnapshotCache.InvalidateAll()
+            SilaAccountCardsSchemaCapabilitiesCache.InvalidateAll()
+            SilaWorkspaceAnalyticsSnapshotCache.InvalidateAll()
         End If
     End Sub
 
@@ -187,7 +187,7 @@ Public NotInheritable Class VelratoWorkspaceReferenceCache
             cancellationToken.ThrowIfCancellationRequested()
             EnsureSession()
             generation = _generation
-            If _storesTask Is Nothing Then _storesTask = VelratoInventoryWorkspaceDataService.LoadAllowedStoresAsync(CancellationToken.None)
+            If _storesTask Is Nothing Then _storesTask = SilaInventoryWorkspaceDataService.LoadAllowedStoresAsync(CancellationToken.None)
             task = _storesTask
         End SyncLock
 

@@ -113,7 +113,7 @@ Public NotInheritable Class VelratoWorkspaceRibbonReducePolicy
         Dim shortcutGroups As New List(Of RibbonPageGroup)()
         For groupIndex = 0 To page.Groups.Count - 1
             Dim group = page.Groups(groupIndex)
-            If VelratoWorkspaceRibbonVisibilityPolicy.IsShortcutGroup(group) Then shortcutGroups.Add(group)
+            If SilaWorkspaceRibbonVisibilityPolicy.IsShortcutGroup(group) Then shortcutGroups.Add(group)
         Next
         For Each group In shortcutGroups
             If page.Groups.Count > 0 AndAlso page.Groups(page.Groups.Count - 1) Is group Then Continue For

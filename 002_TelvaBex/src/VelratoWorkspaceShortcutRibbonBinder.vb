@@ -140,7 +140,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutRibbonBinder
             .ActAsDropDown = True,
             .DropDownControl = _shortcutPopup
         }
-        _shortcutButton.ImageOptions.SvgImage = VelratoWorkspaceShortcutIcons.Star
+        _shortcutButton.ImageOptions.SvgImage = SilaWorkspaceShortcutIcons.Star
         _ribbon.Items.Add(_shortcutButton)
         _generatedItems.Add(_shortcutButton)
 
@@ -150,7 +150,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutRibbonBinder
             .Caption = "إضافة إلى اختصاراتي",
             .Hint = "تثبيت هذا الدفتر أو التقرير أو الشاشة"
         }
-        _contextShortcutItem.ImageOptions.SvgImage = VelratoWorkspaceShortcutIcons.Star
+        _contextShortcutItem.ImageOptions.SvgImage = SilaWorkspaceShortcutIcons.Star
         AddHandler _contextShortcutItem.ItemClick, AddressOf ContextShortcutItem_ItemClick
         _ribbon.Items.Add(_contextShortcutItem)
         _generatedItems.Add(_contextShortcutItem)
@@ -197,10 +197,10 @@ Public NotInheritable Class VelratoWorkspaceShortcutRibbonBinder
 
         ' Any category other than Books or Reports gets the Screens icon.
         Dim categoryIcon = If(category = VelratoWorkspaceShortcutCandidateCategory.Books,
-                              VelratoWorkspaceShortcutIcons.Books,
+                              SilaWorkspaceShortcutIcons.Books,
                               If(category = VelratoWorkspaceShortcutCandidateCategory.Reports,
-                                 VelratoWorkspaceShortcutIcons.Reports,
-                                 VelratoWorkspaceShortcutIcons.Screens))
+                                 SilaWorkspaceShortcutIcons.Reports,
+                                 SilaWorkspaceShortcutIcons.Screens))
 
         Dim categoryMenu = CreateSubMenu(categoryCaption, "category" & CInt(category).ToString(), categoryIcon)
         _shortcutPopup.AddItem(categoryMenu)
@@ -228,7 +228,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutRibbonBinder
                 Dim documentTypeCaption = (If(String.IsNullOrWhiteSpace(firstCandidate.ParentCaption), firstCandidate.Description, firstCandidate.ParentCaption)).Trim()
                 If documentTypeCaption.Length = 0 Then documentTypeCaption = "نوع المستند"
 
-                Dim documentTypeMenu = CreateSubMenu(documentTypeCaption, "documentType" & SafeName(documentTypeGroup.Key), VelratoWorkspaceShortcutIcons.Books)
+                Dim documentTypeMenu = CreateSubMenu(documentTypeCaption, "documentType" & SafeName(documentTypeGroup.Key), SilaWorkspaceShortcutIcons.Books)
                 categoryMenu.AddItem(documentTypeMenu)
 
                 For Each candidate In documentTypeGroup.
@@ -274,7 +274,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutRibbonBinder
         ElseIf candidate.RasterImage IsNot Nothing Then
             item.ImageOptions.Image = candidate.RasterImage
         Else
-            item.ImageOptions.SvgImage = VelratoWorkspaceShortcutIcons.Star
+            item.ImageOptions.SvgImage = SilaWorkspaceShortcutIcons.Star
         End If
         ConfigureMenuItemAppearance(item)
         ' Sets the ☑/☐ caption prefix. The item is created with the bare caption, and this call
@@ -301,7 +301,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutRibbonBinder
             .Caption = caption,
             .Enabled = False
         }
-        _statusItem.ImageOptions.SvgImage = VelratoWorkspaceShortcutIcons.Info
+        _statusItem.ImageOptions.SvgImage = SilaWorkspaceShortcutIcons.Info
         _ribbon.Items.Add(_statusItem)
         _generatedItems.Add(_statusItem)
         _shortcutPopup.AddItem(_statusItem)
@@ -319,7 +319,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutRibbonBinder
             .Caption = "إعادة المحاولة",
             .Hint = "إعادة تحميل الدفاتر والتقارير القابلة للتثبيت"
         }
-        _retryItem.ImageOptions.SvgImage = VelratoWorkspaceShortcutIcons.Retry
+        _retryItem.ImageOptions.SvgImage = SilaWorkspaceShortcutIcons.Retry
         AddHandler _retryItem.ItemClick, AddressOf RetryItem_ItemClick
         _ribbon.Items.Add(_retryItem)
         _generatedItems.Add(_retryItem)
@@ -391,7 +391,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutRibbonBinder
                 .Text = "اختصاراتي",
                 .ShowCaptionButton = False
             }
-            group.ImageOptions.SvgImage = VelratoWorkspaceShortcutIcons.Star
+            group.ImageOptions.SvgImage = SilaWorkspaceShortcutIcons.Star
             page.Groups.Add(group)
             group.ItemLinks.Add(_shortcutButton)
             _generatedGroups.Add(group)
@@ -400,7 +400,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutRibbonBinder
 
         ' Visibility reconciliation and relayout run only when a group was added or moved. The
         ' reduce policy is reapplied on every call.
-        If changed Then VelratoWorkspaceRibbonVisibilityPolicy.ReconcileRibbon(_ribbon, True)
+        If changed Then SilaWorkspaceRibbonVisibilityPolicy.ReconcileRibbon(_ribbon, True)
         VelratoWorkspaceRibbonReducePolicy.Apply(_ribbon)
         If changed Then ApplyRibbonLayout()
     End Sub
@@ -464,8 +464,8 @@ Public NotInheritable Class VelratoWorkspaceShortcutRibbonBinder
         _contextShortcutItem.Caption = If(candidate.IsPinned, "إزالة من اختصاراتي", "إضافة إلى اختصاراتي")
         _contextShortcutItem.Hint = candidate.Caption
         _contextShortcutItem.ImageOptions.SvgImage = If(candidate.IsPinned,
-                                                        VelratoWorkspaceShortcutIcons.StarPinned,
-                                                        VelratoWorkspaceShortcutIcons.Star)
+                                                        SilaWorkspaceShortcutIcons.StarPinned,
+                                                        SilaWorkspaceShortcutIcons.Star)
         e.CustomizationMenu.AddItem(_contextShortcutItem)
         e.ShowCustomizationMenu = True
     End Sub
@@ -558,7 +558,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutRibbonBinder
         Dim anyPinned = _candidateItems.Any(Function(item) item.Checked)
         _shortcutButton.Caption = "تثبيت اختصار"
         _shortcutButton.LargeWidth = 108
-        _shortcutButton.ImageOptions.SvgImage = If(anyPinned, VelratoWorkspaceShortcutIcons.StarPinned, VelratoWorkspaceShortcutIcons.Star)
+        _shortcutButton.ImageOptions.SvgImage = If(anyPinned, SilaWorkspaceShortcutIcons.StarPinned, SilaWorkspaceShortcutIcons.Star)
     End Sub
 
     Private Sub ShowOperationSuccess(candidate As VelratoWorkspaceShortcutCandidate, pinned As Boolean)

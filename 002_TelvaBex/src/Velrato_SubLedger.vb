@@ -84,7 +84,7 @@ Public NotInheritable Class VelratoSubLedgerPickScope
         For Each Ctrl As SilaSubLedgerControl In Me.Controls
             Rows.Add(New VelratoSubLedgerLookupRow With {
                 .TreeID = Ctrl.TreeID,
-                .TypeCaption = VelratoSubLedgerControlService.PartyTypeCaption(Ctrl.PartyType),
+                .TypeCaption = SilaSubLedgerControlService.PartyTypeCaption(Ctrl.PartyType),
                 .AccountName = Ctrl.TreeNum & " - " & Ctrl.TreeName,
                 .DisplayName = Ctrl.DisplayName
             })

@@ -77,7 +77,7 @@ Public NotInheritable Class ZaldaTorEnvironmentSnapshot
         Catch
         End Try
         Try
-            request.ShellMode = SilaMainShellModeResolver.Resolve().ToString()
+            request.ShellMode = VelratoMainShellModeResolver.Resolve().ToString()
         Catch
         End Try
         Try
@@ -217,7 +217,7 @@ Public NotInheritable Class ZaldaTorEnvironmentSnapshot
         ' Sanitized because machine names can contain the user name.
         text.AppendLine("الجهاز: " & Sanitize(Environment.MachineName))
         text.AppendLine("المنطقة الزمنية: " & Sanitize(TimeZoneInfo.Local.Id))
-        Dim inventory As SilaClientDeviceInventory = SilaClientDiagnosticsReporter.CollectInventory()
+        Dim inventory As SilaClientDeviceInventory = VelratoClientDiagnosticsReporter.CollectInventory()
         text.AppendLine("المعالج: " & Sanitize(inventory.CpuModel))
         text.AppendLine("الأنوية: " & If(inventory.Cores.HasValue, inventory.Cores.Value.ToString(CultureInfo.InvariantCulture), "غير معروف"))
         text.AppendLine("الذاكرة (م.ب): " & If(inventory.MemoryMb.HasValue, inventory.MemoryMb.Value.ToString(CultureInfo.InvariantCulture), "غير معروف"))
@@ -433,7 +433,7 @@ Public NotInheritable Class ZaldaTorEnvironmentSnapshot
         Dim text As New StringBuilder()
         text.AppendLine("سجل خدمة سيلا (آخر الأسطر)")
         Try
-            Dim serviceLogFolder = SilaServicePaths.LogFolder
+            Dim serviceLogFolder = VelratoServicePaths.LogFolder
             If Not IO.Directory.Exists(serviceLogFolder) Then
                 text.AppendLine("الخدمة غير مثبتة على هذا الجهاز.")
                 Return text

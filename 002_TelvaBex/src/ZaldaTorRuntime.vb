@@ -135,7 +135,7 @@ Public NotInheritable Class ZaldaTorRuntime
         ' A blank activation key marks the device unregistered. That switches the storage key,
         ' AppCode and ActivationCode to fixed unregistered values below.
         Dim isUnregistered = String.IsNullOrWhiteSpace(GlobalVariables.ActivationKeyCode)
-        Dim deviceFingerprint = VelratoDeviceIdentity.AcceptedOr(GlobalVariables.MachineSerial)
+        Dim deviceFingerprint = SilaDeviceIdentity.AcceptedOr(GlobalVariables.MachineSerial)
 
         ' If no accepted fingerprint comes back, the activation user info serial is used instead.
         If String.IsNullOrWhiteSpace(deviceFingerprint) Then

@@ -220,7 +220,7 @@ Public NotInheritable Class ZaldaTorSqlTransport
             Dim targetVersion As String = Nothing
             Dim moduleVersionId As Guid
             Dim moduleHash() As Byte = Nothing
-            If Not SilaNamedSupportDiagnostic.TryGetLoadedIdentity(targetVersion, moduleVersionId, moduleHash) Then Return
+            If Not VelratoNamedSupportDiagnostic.TryGetLoadedIdentity(targetVersion, moduleVersionId, moduleHash) Then Return
             WithTokenRetry(Of Boolean)(Function(token)
                                            Using connection As New SqlConnection(_connectionString),
                                                  command = CreateConfirmSupportVerificationCommand(token, context.RequestId, context.AcknowledgmentId, targetVersion, moduleVersionId, moduleHash, accepted)

@@ -178,7 +178,7 @@ Public NotInheritable Class SilaReligiousSchedulePlanner
                                        rangeEnd As DateTimeOffset,
                                        preferences As VelratoReligiousNotificationPreferences)
         If Not preferences.DailyContentNotifications Then Return
-        Dim content = SilaReligiousContentService.SelectDailyContent(package, dateValue)
+        Dim content = VelratoReligiousContentService.SelectDailyContent(package, dateValue)
         If content Is Nothing Then Return
         Dim occursAt = AtLibyaTime(dateValue, New TimeSpan(9, 0, 0))
         If occursAt >= rangeStart AndAlso occursAt < rangeEnd Then
@@ -207,7 +207,7 @@ Public NotInheritable Class SilaReligiousSchedulePlanner
         ' day's content. The range is checked before ResolveOccasions is called.
         Dim occursAt = AtLibyaTime(dateValue, New TimeSpan(9, 5, 0))
         If occursAt < rangeStart OrElse occursAt >= rangeEnd Then Return
-        For Each occasion In SilaReligiousContentService.ResolveOccasions(package, dateValue)
+        For Each occasion In VelratoReligiousContentService.ResolveOccasions(package, dateValue)
             Dim caption = occasion.CaptionAr
             If occasion.Status = SilaReligiousOccasionStatus.Predicted Then caption &= " — متوقع، بانتظار الإعلان الرسمي"
             ' Predicted occasions are still listed, but with CanSendDefinitiveNotification False

@@ -106,7 +106,7 @@ Public Class frmActivate
         Next
 
         Text = If(_entryProduct = PelvatixName, "ASAS ERP — التفعيل", "سيلا ERP — التفعيل")
-        VelratoEntryDialogLayout.Configure(Me)
+        SilaEntryDialogLayout.Configure(Me)
 
         Dim shell As New TableLayoutPanel() With {
             .Name = "ActivationShell",
@@ -295,7 +295,7 @@ Public Class frmActivate
         AddHandler _refreshButton.Click, AddressOf RefreshEntryLicense
         AddHandler LookAndFeel.StyleChanged, Sub() ApplyEntryTheme()
         ApplyEntryTheme()
-        VelratoEntryDialogLayout.Primary(SimpleButton4)
+        SilaEntryDialogLayout.Primary(SimpleButton4)
 
         ' Layout is recomputed when the panel resizes or any button's font or text changes, since
         ' widths are measured from text.
@@ -462,11 +462,11 @@ Public Class frmActivate
         Next
         lbllogo.ForeColor = skin.Colors.GetColor("ControlText", ForeColor)
         If _brandPanel IsNot Nothing Then
-            _brandPanel.BackColor = VelratoEntryDialogLayout.BrandBlue
+            _brandPanel.BackColor = SilaEntryDialogLayout.BrandBlue
             For Each label In _brandPanel.Controls.OfType(Of DevExpress.XtraEditors.LabelControl)()
                 label.Appearance.ForeColor = Color.White
                 label.Appearance.Options.UseForeColor = True
-                label.BackColor = VelratoEntryDialogLayout.BrandBlue
+                label.BackColor = SilaEntryDialogLayout.BrandBlue
             Next
             PictureBox3.BackColor = Color.White
         End If
@@ -477,7 +477,7 @@ Public Class frmActivate
         ' 0.5.
         BtnDeleteLicense.Appearance.ForeColor = If(windowColor.GetBrightness() < 0.5F, Color.FromArgb(255, 155, 155), Color.FromArgb(180, 45, 55))
         BtnDeleteLicense.Appearance.Options.UseForeColor = True
-        VelratoEntryDialogLayout.Primary(SimpleButton4)
+        SilaEntryDialogLayout.Primary(SimpleButton4)
         ' The primary button's icon is white, and the delete icon follows that button's red.
         For Each iconEntry As KeyValuePair(Of DevExpress.XtraEditors.SimpleButton, String) In _entryIconPaths
             PaintEntryIcon(iconEntry.Key, iconEntry.Value,
@@ -496,7 +496,7 @@ Public Class frmActivate
             _entryStatus.Text = VelratoCloudRuntime.TrialCaption(
                 VelratoCloudRuntime.Profile.Companies.First(Function(c) c.CompanyId = _cloudCompanyId))
         ElseIf Not CloudEntry Then
-            _entryStatus.Text = If(Not String.IsNullOrWhiteSpace(InitialHint) AndAlso _entryWork.Route = VelratoLicenseRoute.None,
+            _entryStatus.Text = If(Not String.IsNullOrWhiteSpace(InitialHint) AndAlso _entryWork.Route = SilaLicenseRoute.None,
                                    InitialHint,
                                    VelratoActivationRuntime.ActivationStatusCaption(_entryWork))
         End If
@@ -553,8 +553,8 @@ Public Class frmActivate
         ErrorProvider1.Clear()
         ' The serial shown is derived from the same fingerprint that activation sends. The tooltip
         ' lists the parts it is built from.
-        TextSrial.Text = VelratoDeviceIdentity.DisplaySerial(VelratoActivationRuntime.GetCurrentDeviceFingerprint())
-        Dim identity = VelratoDeviceIdentity.Current()
+        TextSrial.Text = SilaDeviceIdentity.DisplaySerial(VelratoActivationRuntime.GetCurrentDeviceFingerprint())
+        Dim identity = SilaDeviceIdentity.Current()
         If identity IsNot Nothing AndAlso _copySerial IsNot Nothing Then
             _copySerial.ToolTip = "ينسخ السيريال. مكونات البصمة: " & String.Join("+", identity.Parts)
         End If
@@ -577,7 +577,7 @@ Public Class frmActivate
         If CloudEntry OrElse _entryWork Is Nothing Then
             Return
         End If
-        If _entryWork.Route <> VelratoLicenseRoute.Grouped AndAlso _entryWork.Route <> VelratoLicenseRoute.Legacy Then
+        If _entryWork.Route <> SilaLicenseRoute.Grouped AndAlso _entryWork.Route <> SilaLicenseRoute.Legacy Then
             Return
         End If
         Dim code As String = Nothing, company As String = Nothing
@@ -992,8 +992,8 @@ Public Class frmActivate
         _supportOpening = True
         UpdateEntryActions()
         Try
-            Select Case VelratoActivationSupportPolicy.Resolve(SystemTypeName, VelratoName, PelvatixName)
-                Case VelratoActivationSupportRoute.CentralSupport
+            Select Case SilaActivationSupportPolicy.Resolve(SystemTypeName, VelratoName, PelvatixName)
+                Case SilaActivationSupportRoute.CentralSupport
                     If CloudEntry Then
                         ZaldaTorRuntime.Open(Me, ZaldaTorEntryPoint.Login, Nothing, Nothing, Nothing)
                         Exit Select
@@ -1001,7 +1001,7 @@ Public Class frmActivate
                     ' The result is not used; support opens whether or not the identity was found.
                     TryPrepareActivationSupportIdentity()
                     ZaldaTorRuntime.Open(Me, ZaldaTorEntryPoint.Login, Nothing, Nothing, Nothing)
-                Case VelratoActivationSupportRoute.RustDesk
+                Case SilaActivationSupportRoute.RustDesk
                     If Not OpenActivationRustDesk() Then
                         DevExpress.XtraEditors.XtraMessageBox.Show(Me, "تعذر فتح RustDesk المعتمد. ثبّت حزمة البرنامج الكاملة ثم أعد المحاولة.",
                                             "الدعم الفني", MessageBoxButtons.OK,
@@ -1021,9 +1021,9 @@ Public Class frmActivate
     End Sub
 
     Private Sub ConfigureSupportButton()
-        Dim route = VelratoActivationSupportPolicy.Resolve(SystemTypeName, VelratoName, PelvatixName)
-        BtnSupport.Visible = route <> VelratoActivationSupportRoute.None
-        If route = VelratoActivationSupportRoute.RustDesk Then
+        Dim route = SilaActivationSupportPolicy.Resolve(SystemTypeName, VelratoName, PelvatixName)
+        BtnSupport.Visible = route <> SilaActivationSupportRoute.None
+        If route = SilaActivationSupportRoute.RustDesk Then
             BtnSupport.Text = "فتح RustDesk"
             BtnSupport.ToolTip = "فتح RustDesk"
         Else
@@ -1057,7 +1057,7 @@ Public Class frmActivate
     ''' a process object is returned.
     ''' </summary>
     Private Function OpenActivationRustDesk() As Boolean
-        Dim resolved = New VelratoRustDeskExecutableResolver(Application.StartupPath).Resolve()
+        Dim resolved = New SilaRustDeskExecutableResolver(Application.StartupPath).Resolve()
         If resolved Is Nothing OrElse Not resolved.IsAvailable Then
             Return False
         End If
@@ -1185,7 +1185,7 @@ Public Class frmActivate
         If CloudEntry OrElse _cloudBusy OrElse _discoveryBusy OrElse _suspendInProgress OrElse _supportOpening OrElse BackgroundWorker1.IsBusy OrElse Not EntryContextCurrent() Then
             Return
         End If
-        If _entryWork.Route = VelratoLicenseRoute.None OrElse _entryWork.Route = VelratoLicenseRoute.Unknown Then
+        If _entryWork.Route = SilaLicenseRoute.None OrElse _entryWork.Route = SilaLicenseRoute.Unknown Then
             _entryStatus.Text = "اختر الشركة ثم اضغط «أصلح هذا الجهاز»."
             Return
         End If
@@ -1232,8 +1232,8 @@ Public Class frmActivate
                 Dim refreshed = Await Task.Run(Function() VelratoActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Manual, 8, _entryWork))
                 If AcceptRefreshedEntryWork(refreshed) Then
                     _entryStatus.Text = refreshed.Message
-                    If refreshed.Status = VelratoLicenseRefreshStatus.Refreshed OrElse
-                       refreshed.Status = VelratoLicenseRefreshStatus.Unchanged Then
+                    If refreshed.Status = SilaLicenseRefreshStatus.Refreshed OrElse
+                       refreshed.Status = SilaLicenseRefreshStatus.Unchanged Then
                         ShowEntryStatus()
                     End If
                 End If
@@ -1297,16 +1297,16 @@ Public Class frmActivate
                 Return
             End If
             If _discovery.Response.Outcome = SilaGroupedOutcome.Grouped Then
-                If work.Route = VelratoLicenseRoute.None OrElse work.Route = VelratoLicenseRoute.Unknown Then
+                If work.Route = SilaLicenseRoute.None OrElse work.Route = SilaLicenseRoute.Unknown Then
                     ' No company is selected yet: make sure the subscription's company does not
                     ' already exist locally before offering to create it.
                     Try
                         ' The company database connection is built from the saved settings,
                         ' because no company is selected to supply one.
-                        Dim groupedRecoveryProfile = New VelratoStartupConnectionProfile(
+                        Dim groupedRecoveryProfile = New SilaStartupConnectionProfile(
                             My.Settings.server_name, My.Settings.name_sa, My.Settings.pas_sa,
                             My.Settings.Company_db, False)
-                        Dim groupedRecoveryConnection = VelratoStartupConnectionDefaults.BuildCompanyConnectionString(
+                        Dim groupedRecoveryConnection = SilaStartupConnectionDefaults.BuildCompanyConnectionString(
                             groupedRecoveryProfile, groupedRecoveryProfile.CompanyDatabase,
                             Convert.ToString(AccessPort))
                         Dim businessExists =
@@ -1378,7 +1378,7 @@ Public Class frmActivate
                     End Using
                 End If
             ElseIf SystemTypeName <> VelratoName AndAlso _discovery.Response.Outcome = SilaGroupedOutcome.Ungrouped AndAlso
-               work.Route = VelratoLicenseRoute.Grouped Then
+               work.Route = SilaLicenseRoute.Grouped Then
                 ' A grouped company may only switch to this code when its subscription was deleted.
                 Dim deletedDiscovery = _discovery
                 ' The discovery is held in a local so the background lambda does not see a later
@@ -1416,7 +1416,7 @@ Public Class frmActivate
                     Return
                 End If
             ElseIf _discovery.Response.Outcome <> SilaGroupedOutcome.Ungrouped OrElse
-                   (SystemTypeName <> VelratoName AndAlso work.Route = VelratoLicenseRoute.Grouped) Then
+                   (SystemTypeName <> VelratoName AndAlso work.Route = SilaLicenseRoute.Grouped) Then
                 If SystemTypeName = VelratoName Then
                     ShowReplacementResult(New SilaActivationReplacementResult() With {
                         .Status = _discovery.Response.ResultCode
@@ -1424,7 +1424,7 @@ Public Class frmActivate
                 Else
                     DevExpress.XtraEditors.XtraMessageBox.Show(Me,
                         VelratoGroupedActivationService.DiscoveryFailureMessage(_discovery.Response,
-                                                                            work.Route = VelratoLicenseRoute.Grouped),
+                                                                            work.Route = SilaLicenseRoute.Grouped),
                         "التفعيل")
                 End If
                 Return
@@ -1442,7 +1442,7 @@ Public Class frmActivate
                 ' is not linked online. Such a code goes through the ordinary legacy worker
                 ' instead.
                 Dim legacyReplacement = plan.Preflight.ResultCode = "INVALID_KEY" AndAlso
-                    (work.Route = VelratoLicenseRoute.Legacy OrElse work.Route = VelratoLicenseRoute.NoCompany) AndAlso
+                    (work.Route = SilaLicenseRoute.Legacy OrElse work.Route = SilaLicenseRoute.NoCompany) AndAlso
                     Await Task.Run(Function() VelratoActivationRuntime.IsLegacyCodeUnlinkedOnline(_enteredCode, VelratoActivationRuntime.GetCurrentDeviceFingerprint(), "TelvaBex"))
                 If legacyReplacement Then
                     ' An unlinked legacy code goes through the ordinary legacy activation.

@@ -85,7 +85,7 @@ Public Class frmActivationInfo
 
     Private Sub ReloadLicenseFields()
         LBLACTIVATIONOWNER.Text = GlobalVariables.ActivationKeyOwner
-        LBLPCSERIAL.Text = VelratoDeviceIdentity.DisplaySerial(GlobalVariables.MachineSerial)
+        LBLPCSERIAL.Text = SilaDeviceIdentity.DisplaySerial(GlobalVariables.MachineSerial)
         LBLACTIVATIONCODE.Text = GlobalVariables.ActivationKeyCode
         ' Snapshot of the modules shown, for later comparison.
         oldActivaitionModule_Vaule = GlobalVariables.ActivationModule
@@ -218,8 +218,8 @@ Public Class frmActivationInfo
         ' result is never Nothing below.
         Dim result = TryCast(e.Result, SilaLicenseRefreshResult)
         If result Is Nothing Then result = RefreshResult
-        If result Is Nothing Then result = SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.Error, "تعذر إكمال تحديث الاشتراك. أعد المحاولة لاحقًا؛ التفعيل الحالي محفوظ.", False, Nothing)
-        If result.Status = VelratoLicenseRefreshStatus.Updated Then
+        If result Is Nothing Then result = SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.Error, "تعذر إكمال تحديث الاشتراك. أعد المحاولة لاحقًا؛ التفعيل الحالي محفوظ.", False, Nothing)
+        If result.Status = SilaLicenseRefreshStatus.Updated Then
             ' Re-snapshot so later comparisons start from the updated modules.
             oldActivaitionModule_Vaule = GlobalVariables.ActivationModule
 
@@ -235,10 +235,10 @@ Public Class frmActivationInfo
                     String.Empty)
             bizMessage.Buttons = {DialogResult.OK}
             XtraMessageBox.Show(bizMessage).ToString()
-        ElseIf result.Status = VelratoLicenseRefreshStatus.Unchanged Then
+        ElseIf result.Status = SilaLicenseRefreshStatus.Unchanged Then
             XtraMessageBox.Show("لا يوجد تحديث جديد؛ التفعيل الحالي ساري.",
                     "تحديث الاشتراك", MessageBoxButtons.OK, MessageBoxIcon.Information)
-        ElseIf result.Status = VelratoLicenseRefreshStatus.InvalidLicenseConfirmed Then
+        ElseIf result.Status = SilaLicenseRefreshStatus.InvalidLicenseConfirmed Then
             XtraMessageBox.Show(result.Message,
                     "الاشتراك", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         Else
@@ -328,7 +328,7 @@ Public Class frmActivationInfo
     Private Sub BtnSupportReport_Click(sender As Object, e As EventArgs) Handles BtnSupportReport.Click
         If _suspendInProgress OrElse BackgroundWorker1.IsBusy Then Return
         Dim lines As New List(Of String)
-        lines.Add(VelratoDeviceIdentity.SupportReport())
+        lines.Add(SilaDeviceIdentity.SupportReport())
         lines.Add("عدد مجلدات التفعيل: " & VelratoActivationRuntime.StoredActivationRootCount().ToString())
         ' Only the last 40 lines of the activation log are included.
         Dim recentLogLines = VelratoActivationLog.ReadTailLines(40)

@@ -122,7 +122,7 @@ Partial Public Class FrmChoseCombany
             Using activationInfo As New frmActivationInfo()
                 activationInfo.ShowDialog(Me)
                 If activationInfo.ActivationWasCleared Then
-                    SilaStartupCoordinator.HandleLocalActivationCleared()
+                    VelratoStartupCoordinator.HandleLocalActivationCleared()
                 End If
             End Using
             Return
@@ -132,7 +132,7 @@ Partial Public Class FrmChoseCombany
                 Using activationInfo As New frmActivationInfo()
                     activationInfo.ShowDialog(Me)
                     If activationInfo.ActivationWasCleared Then
-                        SilaStartupCoordinator.HandleLocalActivationCleared()
+                        VelratoStartupCoordinator.HandleLocalActivationCleared()
                     End If
                 End Using
                 Return
@@ -179,7 +179,7 @@ Partial Public Class FrmChoseCombany
                     Using activationInfo As New frmActivationInfo()
                         activationInfo.ShowDialog(Me)
                         If activationInfo.ActivationWasCleared Then
-                            SilaStartupCoordinator.HandleLocalActivationCleared()
+                            VelratoStartupCoordinator.HandleLocalActivationCleared()
                         End If
                     End Using
                 ElseIf Not String.IsNullOrWhiteSpace(initialization.Message) Then
@@ -275,7 +275,7 @@ Partial Public Class FrmChoseCombany
         Try
             Dim databaseName As String = Convert.ToString(GridView1.GetFocusedRowCellValue("databasename"))
             Dim companyName As String = Convert.ToString(GridView1.GetFocusedRowCellValue("COMPANY"))
-            If SilaBranchProfileStore.HasAny() Then
+            If VelratoBranchProfileStore.HasAny() Then
                 ' A non-zero result means the branch fallback took over the open, so cloud
                 ' authorization is skipped. The Finally block still clears the flags.
                 If Await TryBranchFallbackAtOpenAsync(databaseName, companyName, False) <> 0 Then
@@ -289,7 +289,7 @@ Partial Public Class FrmChoseCombany
                 Return
             End If
             Dim connectionString As String = SilaCloudRuntime.ConnectionString(SilaCloudRuntime.Profile.RegistryDatabase)
-            Await SilaStartupCoordinator.StartCompanySession(Me, Nothing, connectionString, databaseName, False,
+            Await VelratoStartupCoordinator.StartCompanySession(Me, Nothing, connectionString, databaseName, False,
                                                              Function() MarkSelectorCompleted(), Nothing)
             If ReferenceEquals(OBJ.SQLconn, branchSession) Then
                 branchSession = Nothing

@@ -2,7 +2,7 @@ Imports DevExpress.XtraBars.Navigation
 Imports DevExpress.XtraEditors
 Imports DevExpress.XtraGrid.Views.Base
 Imports DevExpress.XtraTab
-Imports TelvaBex.SilaCrmUi
+Imports TelvaBex.VelratoCrmUi
 
 Partial Public Class FrmCrmToday
     Inherits DevExpress.XtraEditors.XtraForm
@@ -32,14 +32,14 @@ Partial Public Class FrmCrmToday
                     Dim report = RptCrmRepVisits.Build(dt, RouteUserName(),
                                                        day.ToString("yyyy/MM/dd",
                                                        Globalization.CultureInfo.InvariantCulture),
-                                                       SilaRfqPrintService.CompanyRow(0, OBJ.SQLconn.ConnectionString))
+                                                       VelratoRfqPrintService.CompanyRow(0, OBJ.SQLconn.ConnectionString))
                     ' The document is generated before it is handed to the viewer, so the dialog
                     ' opens on a built document.
                     report.CreateDocument()
                     Using frm As New FrmReport()
                         frm.docViewer.DocumentSource = report
                         frm.DocumentTitel = "تقرير زيارات المندوب — " & RouteUserName()
-                        SilaFormPlacement.CenterOnOwner(frm, Me, False)
+                        VelratoFormPlacement.CenterOnOwner(frm, Me, False)
                         frm.ShowDialog(Me)
                     End Using
                     StatusLabel.Text = "عُرض تقرير زيارات المندوب للطباعة."
@@ -58,7 +58,7 @@ Partial Public Class FrmCrmToday
                                                             CStr(r("PartyName")), trId, trName,
                                                             CDec(r("Balance")),
                                                             If(IsDBNull(r("CurrName")), "", CStr(r("CurrName"))))
-                        SilaFormPlacement.CenterOnOwner(f, Me, False)
+                        VelratoFormPlacement.CenterOnOwner(f, Me, False)
                         f.ShowDialog(Me)
                     End Using
                     ' Collections reload whatever the dialog result was, so balances and reminder
@@ -143,7 +143,7 @@ Partial Public Class FrmCrmToday
                         End If
                     End If
                     Using f As New FrmCrmAssign(service, partyIds, noNextId, 0L, "")
-                        SilaFormPlacement.CenterOnOwner(f, Me, False)
+                        VelratoFormPlacement.CenterOnOwner(f, Me, False)
                         f.ShowDialog(Me)
                     End Using
                     LoadData()

@@ -7,11 +7,11 @@ Partial Public Class FrmFatora
 
     Private Async Sub BtnNewAndDon_Click(sender As Object, e As EventArgs) Handles BtnFatoraDon.Click
         If VelratoBranchMode.IsBranchDatabase AndAlso
-           VelratoBranchMode.RefuseSeededDocument(Me, VelratoBranchHeader.Invoice, OBJ.ToDec(FatoraID.Text, Nothing), DocumentType_Sheet) Then
+           VelratoBranchMode.RefuseSeededDocument(Me, SilaBranchHeader.Invoice, OBJ.ToDec(FatoraID.Text, Nothing), DocumentType_Sheet) Then
             Exit Sub
         End If
         If VelratoBranchMode.IsBranchDatabase AndAlso
-           VelratoBranchMode.RefuseAnsweredDocument(Me, VelratoBranchHeader.Invoice, OBJ.ToDec(FatoraID.Text, Nothing), DocumentType_Sheet) Then
+           VelratoBranchMode.RefuseAnsweredDocument(Me, SilaBranchHeader.Invoice, OBJ.ToDec(FatoraID.Text, Nothing), DocumentType_Sheet) Then
             Exit Sub
         End If
 

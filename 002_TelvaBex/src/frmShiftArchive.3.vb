@@ -22,7 +22,7 @@ Partial Public Class FrmShiftArchive
         Dim visibleQaidIDs As New System.Collections.Generic.HashSet(Of Long)()
         ' An empty set returns early above, so this never builds an empty IN (). Ids are formatted
         ' with the invariant culture so the list holds no group separators.
-        Using qt As DataTable = SilaReadOnlyDataLoader.ExecuteDataTable("SELECT QaidID FROM dbo.TblQaidNo WHERE QaidID IN (" & String.Join(",", qaidIDs.Select(Function(id) id.ToString(CultureInfo.InvariantCulture))) & ")", 30)
+        Using qt As DataTable = VelratoReadOnlyDataLoader.ExecuteDataTable("SELECT QaidID FROM dbo.TblQaidNo WHERE QaidID IN (" & String.Join(",", qaidIDs.Select(Function(id) id.ToString(CultureInfo.InvariantCulture))) & ")", 30)
             For Each itm As DataRow In qt.Rows
                 visibleQaidIDs.Add(CLng(OBJ.ToDec(itm("QaidID"))))
             Next
@@ -58,7 +58,7 @@ Partial Public Class FrmShiftArchive
         ElseIf ShiftStatus.SelectedIndex = 2 Then
             Sh &= " AND ISNULL(ShiftStatus,0)=1"
         End If
-        Sh &= SilaBranchScope.ReportFilter("TblUserShift.BranchID", BranchID.Text)
+        Sh &= VelratoBranchScope.ReportFilter("TblUserShift.BranchID", BranchID.Text)
         Dim branchNameColumn = If(SilaBranchSession.Active(), ", (SELECT b.BranchName FROM TblBranch b WHERE b.BranchID=TblUserShift.BranchID) AS BranchName", "")
         ' STUFF drops the first two characters, the leading "، " separator. TYPE with .value
         ' returns the names without XML entity escaping.

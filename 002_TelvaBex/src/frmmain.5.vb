@@ -5,7 +5,7 @@ Partial Public Class FrmMain
 
     Private Shared Function ReminderRound(cs As String, userNo As Long, computer As String) As ReminderRoundResult
         Dim round As New ReminderRoundResult
-        Dim settings As SilaReminderSettingsSnapshot = SilaReminderService.LoadSettings(cs)
+        Dim settings As VelratoReminderSettingsSnapshot = SilaReminderService.LoadSettings(cs)
         ' Without the schema, an empty round is returned with Sound at its default, so nothing is
         ' shown and no sound plays.
         If Not settings.SchemaReady Then Return round
@@ -14,7 +14,7 @@ Partial Public Class FrmMain
         Try
             ' If deciding whether the central service is in use throws, this client falls back to
             ' syncing locally.
-            useCentralService = SilaServiceJobClient.ShouldUseService(cs, "reminders.sync")
+            useCentralService = VelratoServiceJobClient.ShouldUseService(cs, "reminders.sync")
         Catch
             useCentralService = False
         End Try
@@ -263,7 +263,7 @@ Partial Public Class FrmMain
 
     Public Sub RefreshWorkspaceCatalog()
         If workspaceHome Is Nothing OrElse workspaceHome.IsDisposed OrElse RibbonControl1 Is Nothing Then Return
-        SilaWorkspaceAuthorizationService.InvalidateDataScopeCache()
+        VelratoWorkspaceAuthorizationService.InvalidateDataScopeCache()
         ' Clearing the stamp forces the next ApplyNewModuleSecurity to rebuild even when
         ' CatalogOnce is on.
         _workspaceCatalogBuildStamp = Nothing
@@ -276,8 +276,8 @@ Partial Public Class FrmMain
         ' presentation version changes. Any of these triggers a rebuild.
         Dim buildStamp As String = VelratoSessionContext.Current.CacheKey & "|" &
             SilaPermissionEvaluator.InvalidationStamp & "|" &
-            SilaWorkspaceAuthorizationService.PermissionPresentationVersion
-        If SilaStartupPerformanceSwitches.CatalogOnce AndAlso
+            VelratoWorkspaceAuthorizationService.PermissionPresentationVersion
+        If VelratoStartupPerformanceSwitches.CatalogOnce AndAlso
             String.Equals(_workspaceCatalogBuildStamp, buildStamp, StringComparison.Ordinal) AndAlso
             String.Equals(_workspaceCatalogSessionKey, VelratoSessionContext.Current.CacheKey, StringComparison.Ordinal) Then Return
         ' Each Begin call here is paired with an End call in Finally, including the early Return
@@ -336,10 +336,10 @@ Partial Public Class FrmMain
 
     Private Function WorkspaceHomeUtilityPermitted(kind As VelratoWorkspaceHomeUtilityKind) As Boolean
         If kind = VelratoWorkspaceHomeUtilityKind.WhatsApp Then
-            Dim userNo As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+            Dim userNo As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
             ' WhatsApp first needs the bar permission. Administrators are then checked against the
             ' license only, and everyone else against the ribbon item.
-            If Not SilaWhatsAppAccessPolicy.HasCurrentBarPermission(userNo) Then Return False
+            If Not VelratoWhatsAppAccessPolicy.HasCurrentBarPermission(userNo) Then Return False
             If SilaWorkspaceEffectiveAccessPolicy.IsAdministrator(userNo) Then
                 Return PermissionLicenseAllowed("BarWhatsApp", False)
             End If
@@ -351,9 +351,9 @@ Partial Public Class FrmMain
     Private Sub BindWorkspaceHomeUtilities()
         ' The home utilities count as authenticated only after the session is initialized and
         ' while no presentation is being prepared.
-        Dim authenticated As Boolean = SilaWorkspaceHomeUtilityPolicy.IsAuthenticated(
+        Dim authenticated As Boolean = VelratoWorkspaceHomeUtilityPolicy.IsAuthenticated(
             AuthenticatedSessionInitialized AndAlso Not _preparingAuthenticatedPresentation,
-            SilaWorkspaceAuthorizationService.CurrentUserNumber())
+            VelratoWorkspaceAuthorizationService.CurrentUserNumber())
         workspaceHome.BindHomeUtilities(authenticated,
             AddressOf WorkspaceHomeUtilityPermitted,
             Function(kind) If(WorkspaceHomeUtilitySource(kind) Is Nothing, Nothing, WorkspaceHomeUtilitySource(kind).ImageOptions.SvgImage),
@@ -362,7 +362,7 @@ Partial Public Class FrmMain
 
     Private Sub workspaceHome_UtilityRequested(kind As VelratoWorkspaceHomeUtilityKind) Handles workspaceHome.UtilityRequested
         If Not UseSilaWorkspace OrElse Not AuthenticatedSessionInitialized OrElse _preparingAuthenticatedPresentation Then Return
-        If Not SilaWorkspaceHomeUtilityPolicy.IsAllowed(kind, True, AddressOf WorkspaceHomeUtilityPermitted) Then
+        If Not VelratoWorkspaceHomeUtilityPolicy.IsAllowed(kind, True, AddressOf WorkspaceHomeUtilityPermitted) Then
             ' A utility that is no longer allowed is not run. The buttons are rebound so the home
             ' screen shows current permissions.
             BindWorkspaceHomeUtilities()
@@ -374,7 +374,7 @@ Partial Public Class FrmMain
         End If
         Dim item As DevExpress.XtraBars.BarItem = WorkspaceHomeUtilitySource(kind)
         If item Is Nothing Then Return
-        If SilaWorkspaceHomeUtilityPolicy.IsPublicUtility(kind) Then
+        If VelratoWorkspaceHomeUtilityPolicy.IsPublicUtility(kind) Then
             Select Case kind
                 ' Public utilities call the ribbon click handlers directly with Nothing as the
                 ' event args.

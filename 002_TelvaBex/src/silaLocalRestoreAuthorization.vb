@@ -16,7 +16,7 @@ Public NotInheritable Class SilaLocalRestoreAuthorization
         sessionIsAuthenticated = isAuthenticated
         userNo = currentUser
         sessionKey = VelratoSessionContext.Current.CacheKey
-        permissionIdentity = SilaWorkspaceAuthorizationService.CurrentPermissionIdentity()
+        permissionIdentity = VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity()
 
         Dim localConnection = TelvaBexModule.OBJ.SQLconn
         server = localConnection.DataSource
@@ -32,7 +32,7 @@ Public NotInheritable Class SilaLocalRestoreAuthorization
     Friend Shared Function Capture(isAuthenticated As Func(Of Boolean)) As SilaLocalRestoreAuthorization
         If isAuthenticated Is Nothing OrElse Not isAuthenticated() Then Return Nothing
 
-        Dim currentUser = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim currentUser = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         If currentUser = 0 Then Return Nothing
         If currentUser < 0 Then
             Throw New UnauthorizedAccessException("لم تكتمل جلسة المستخدم الحالية.")
@@ -46,10 +46,10 @@ Public NotInheritable Class SilaLocalRestoreAuthorization
             Throw New UnauthorizedAccessException("افتح النشاط المحلي المطلوب قبل الاستعادة.")
         End If
         If Not sessionIsAuthenticated() OrElse
-           userNo <> SilaWorkspaceAuthorizationService.CurrentUserNumber() OrElse
+           userNo <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() OrElse
            Not String.Equals(sessionKey, VelratoSessionContext.Current.CacheKey, StringComparison.Ordinal) OrElse
            Not String.Equals(permissionIdentity,
-                             SilaWorkspaceAuthorizationService.CurrentPermissionIdentity(),
+                             VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity(),
                              StringComparison.Ordinal) Then
             Throw New UnauthorizedAccessException(
                 "تغير المستخدم أو صلاحياته. أغلق شاشة الاستعادة وافتحها من جديد.")
@@ -62,7 +62,7 @@ Public NotInheritable Class SilaLocalRestoreAuthorization
                                Convert.ToString(TelvaBexModule.DataBaseName))
         If Not String.Equals(server, target.DataSource, StringComparison.OrdinalIgnoreCase) OrElse
            Not String.Equals(server, localConnection.DataSource, StringComparison.OrdinalIgnoreCase) OrElse
-           Not String.Equals(database, SilaPortableRestoreService.CurrentDatabase(connectionString, registry), StringComparison.OrdinalIgnoreCase) OrElse
+           Not String.Equals(database, VelratoPortableRestoreService.CurrentDatabase(connectionString, registry), StringComparison.OrdinalIgnoreCase) OrElse
            Not String.Equals(database, localDatabase, StringComparison.OrdinalIgnoreCase) OrElse
            Not String.Equals(database,
                              Convert.ToString(TelvaBexModule.DataBaseName),

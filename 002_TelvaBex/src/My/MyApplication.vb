@@ -1,9 +1,9 @@
 Namespace My
     Partial Friend Class MyApplication
         Private Sub MyApplication_Startup(sender As Object, e As ApplicationServices.StartupEventArgs) Handles Me.Startup
-            VelratoDevExpressRuntimeResolver.Install()
+            SilaDevExpressRuntimeResolver.Install()
             Try
-                VelratoDevExpressArabicText.Install()
+                SilaDevExpressArabicText.Install()
             Catch
             End Try
             Try
@@ -21,7 +21,7 @@ Namespace My
             End Try
 
             Dim exitCode As Integer
-            If VelratoHeadlessCompanyHost.TryHandle(e.CommandLine, exitCode) Then
+            If SilaHeadlessCompanyHost.TryHandle(e.CommandLine, exitCode) Then
                 Environment.ExitCode = exitCode
                 ' Cancelling stops the main form from being created, so a headless run exits with
                 ' the host's code.
@@ -37,8 +37,8 @@ Namespace My
             sender As Object,
             e As ApplicationServices.UnhandledExceptionEventArgs) Handles Me.UnhandledException
 
-            If TypeOf e.Exception.GetBaseException() Is VelratoCompanyLinkLostException AndAlso
-               Not VelratoHeadlessCompanyHost.IsHeadless Then
+            If TypeOf e.Exception.GetBaseException() Is SilaCompanyLinkLostException AndAlso
+               Not SilaHeadlessCompanyHost.IsHeadless Then
                 Dim mainForm = Application.OpenForms.OfType(Of FrmMain)().FirstOrDefault()
                 If mainForm IsNot Nothing Then
                     mainForm.ShowCompanyLinkLostNotice()
@@ -50,7 +50,7 @@ Namespace My
             End If
 
             VelratoWorkspacePerformanceTrace.WriteCrash(e.Exception)
-            If VelratoHeadlessCompanyHost.IsHeadless Then
+            If SilaHeadlessCompanyHost.IsHeadless Then
                 VelratoFailureDiagnostics.Capture(e.Exception, "Unhandled.Headless", "", Nothing)
             Else
                 Try
