@@ -1,5 +1,3 @@
-Imports System.Drawing
-
 ''' <summary>
 ''' One row of the "my day" grid on the workspace home: pending documents of a module, the alerts
 ''' line or the last document worked on. The grid binds IconImage, Caption and CountText; a click
