@@ -57,7 +57,7 @@ Partial Public Class FrmSearchTree
                 resolvedID = -1L
             ElseIf _subLedgerScope.DefaultControlID > 0 AndAlso items.Any(Function(r) r.TreeID = _subLedgerScope.DefaultControlID) Then
                 resolvedID = _subLedgerScope.DefaultControlID
-            ElseIf _subLedgerScope.Mode = VelratoSubLedgerScopeMode.Restricted AndAlso items.Count = 1 Then
+            ElseIf _subLedgerScope.Mode = VelratoSubLedgerPickMode.AllowedControlsExactOnly AndAlso items.Count = 1 Then
                 resolvedID = items(0).TreeID
             ElseIf items.Any(Function(r) r.TreeID = -1L) Then
                 resolvedID = -1L
@@ -146,8 +146,8 @@ Partial Public Class FrmSearchTree
             ' search.
             Return If(_subLedgerScope.Controls.Any(Function(c) c.TreeID = chosen), New Long() {chosen}, New Long() {})
         End If
-        If _subLedgerScope.Mode = VelratoSubLedgerScopeMode.Restricted Then Return New Long() {}
-        If _subLedgerScope.Mode = VelratoSubLedgerScopeMode.Unrestricted Then Return Nothing
+        If _subLedgerScope.Mode = VelratoSubLedgerPickMode.AllowedControlsExactOnly Then Return New Long() {}
+        If _subLedgerScope.Mode = VelratoSubLedgerPickMode.Unrestricted Then Return Nothing
         Return _subLedgerScope.Controls.Select(Function(c) c.TreeID).ToArray()
     End Function
 
@@ -185,7 +185,7 @@ Partial Public Class FrmSearchTree
                     "لا يوجد حساب مالي متاح للأستاذ المساعد ضمن نطاق الشاشة وصلاحياتك.")
         ElseIf ChosenSubLedgerControlID() > 0 Then
             SubLedgerHint.Text = "البحث ضمن الحساب المالي المختار، مع مراعاة صلاحياتك."
-        ElseIf _subLedgerScope.Mode = VelratoSubLedgerScopeMode.Restricted Then
+        ElseIf _subLedgerScope.Mode = VelratoSubLedgerPickMode.AllowedControlsExactOnly Then
             SubLedgerHint.Text = "اختر الحساب المالي أولًا لعرض حساباته التحليلية."
         Else
             SubLedgerHint.Text = "اختر الحساب المالي يدويًا لتصفية البحث حسب نوعه."

@@ -69,7 +69,7 @@ Public Class FrmWorkspaceForeignCurrency
     ''' </summary>
     Private Sub ScheduleIdleAutoLoad()
         If Not VelratoWorkspacePerformanceOptions.AutoLoadAnalytics OrElse
-           VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceIdleAutoLoadHealthState.Healthy Then
+           VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceAutoLoadHealthState.Healthy Then
             moduleDashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
             Return
         End If
@@ -149,7 +149,7 @@ Public Class FrmWorkspaceForeignCurrency
     Private Sub LifecycleCancelPendingLoads() Implements ISilaWorkspaceModuleLifecycle.CancelPendingLoads
         Interlocked.Increment(_refreshVersion)
         _autoReveal.Abandon()
-        If VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceIdleAutoLoadHealthState.Healthy Then
+        If VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceAutoLoadHealthState.Healthy Then
             moduleDashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
         End If
         CancelCurrentLoad()

@@ -833,7 +833,7 @@ Public Class FrmWorkspaceInventory
         ' When automatic loading is switched off or the coordinator is not healthy, the dashboard
         ' gets an on-demand prompt instead of a scheduled load.
         If Not VelratoWorkspacePerformanceOptions.AutoLoadAnalytics OrElse
-           VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceOperationHealthState.Active Then
+           VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceAutoLoadHealthState.Healthy Then
             If dashboard IsNot Nothing Then
                 dashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
             End If
@@ -907,7 +907,7 @@ Public Class FrmWorkspaceInventory
         Interlocked.Increment(_refreshVersion)
         _autoReveal.Abandon()
         If dashboard IsNot Nothing AndAlso
-           VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceOperationHealthState.Active Then
+           VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceAutoLoadHealthState.Healthy Then
             dashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
         End If
         CancelAndDispose(_snapshotCancellation)

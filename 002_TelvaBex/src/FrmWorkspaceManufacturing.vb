@@ -718,7 +718,7 @@ Partial Public Class FrmWorkspaceManufacturing
         ' When auto-load is off or the coordinator is unhealthy, the dashboard waits for an
         ' explicit refresh instead.
         If Not VelratoWorkspacePerformanceOptions.AutoLoadAnalytics OrElse
-           VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceHealthState.Healthy Then
+           VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceAutoLoadHealthState.Healthy Then
             dashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
             Return
         End If
@@ -794,7 +794,7 @@ Partial Public Class FrmWorkspaceManufacturing
         ' stage.
         Interlocked.Increment(_refreshVersion)
         _autoReveal.Abandon()
-        If VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceHealthState.Healthy Then
+        If VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceAutoLoadHealthState.Healthy Then
             dashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
         End If
         CancelAndDispose(_analyticsCancellation)

@@ -509,7 +509,7 @@ Partial Public Class FrmWorkspaceModuleHub
         ' If automatic loading is turned off, or the coordinator is not healthy, nothing is
         ' scheduled. The dashboard shows an on-demand prompt instead, and data loads only when the
         ' user presses refresh.
-        If Not VelratoWorkspacePerformanceOptions.AutoLoadAnalytics OrElse VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceIdleAutoLoadHealthState.Healthy Then
+        If Not VelratoWorkspacePerformanceOptions.AutoLoadAnalytics OrElse VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceAutoLoadHealthState.Healthy Then
             Me.moduleDashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
             Return
         End If
@@ -645,7 +645,7 @@ Partial Public Class FrmWorkspaceModuleHub
     Private Sub CancelDashboardLoad()
         Threading.Interlocked.Increment(Me._refreshVersion)
         Me._autoReveal.Abandon()
-        If VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceIdleAutoLoadHealthState.Healthy Then
+        If VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceAutoLoadHealthState.Healthy Then
             Me.moduleDashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
         End If
         CancelAndDispose(Me._summaryCancellation)

@@ -116,7 +116,7 @@ Partial Public Class FrmWorkspaceSales
         ' When auto load is turned off or the coordinator is unhealthy, the dashboard asks for a
         ' manual refresh instead.
         If Not VelratoWorkspacePerformanceOptions.AutoLoadAnalytics OrElse
-           VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceModuleHealthState.Healthy Then
+           VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceAutoLoadHealthState.Healthy Then
             dashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
             Return
         End If
@@ -174,7 +174,7 @@ Partial Public Class FrmWorkspaceSales
         ' their results are discarded.
         Threading.Interlocked.Increment(_refreshVersion)
         _autoReveal.Abandon()
-        If VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceModuleHealthState.Healthy Then
+        If VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceAutoLoadHealthState.Healthy Then
             dashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
         End If
         ' CancelAndDispose also sets these fields to Nothing.

@@ -535,7 +535,7 @@ Public Module JsonActivationHelper
            String.IsNullOrWhiteSpace(model.System_Serial) OrElse
            String.IsNullOrWhiteSpace(model.ActivationType) Then Return False
         If model.IsModernLicense Then
-            If VelratoClientLicenseState.ParseLicenseKind(model.LicenseKind) = SilaLicenseKind.Unknown OrElse
+            If VelratoClientLicenseState.ParseLicenseKind(model.LicenseKind) = LicenseKind.Unknown OrElse
                String.IsNullOrWhiteSpace(model.LicenseStatus) Then Return False
         End If
 
@@ -575,7 +575,7 @@ Public Module JsonActivationHelper
            String.IsNullOrWhiteSpace(model.AuthorityStopScope) OrElse
            model.AuthorityDecisionUtc = Nothing Then Return False
         If model.IsModernLicense Then
-            If VelratoClientLicenseState.ParseLicenseKind(model.LicenseKind) = SilaLicenseKind.Unknown OrElse
+            If VelratoClientLicenseState.ParseLicenseKind(model.LicenseKind) = LicenseKind.Unknown OrElse
                String.IsNullOrWhiteSpace(model.LicenseStatus) Then Return False
         End If
         Dim decision = model.AuthorityDecision.Trim().ToUpperInvariant()

@@ -289,7 +289,7 @@ Friend NotInheritable Class SilaNativeFinancialStatementsRead
                 result = SilaFinancialStatementsScopedRead.ReadDraftReadOnly(request, scope, 0L, False)
                 ' A result counts only when it succeeded and carries a package. Otherwise its
                 ' own message is raised.
-                If result Is Nothing OrElse result.State <> SilaFinancialScopedReadState.Succeeded OrElse result.Package Is Nothing Then Throw New InvalidOperationException(If(result Is Nothing, "لم تكتمل قراءة القوائم المالية.", result.Message))
+                If result Is Nothing OrElse result.State <> SilaFinancialReadState.Complete OrElse result.Package Is Nothing Then Throw New InvalidOperationException(If(result Is Nothing, "لم تكتمل قراءة القوائم المالية.", result.Message))
                 reportRead.CompleteRead()
             End Using
         End Using

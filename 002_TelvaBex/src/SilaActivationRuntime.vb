@@ -78,7 +78,7 @@ Partial Public Module SilaActivationRuntime
             End If
 
             If VelratoClientLicenseState.ParseLicenseKind(state.LicenseKindText) =
-           SilaClientLicenseKind.Unknown Then
+           LicenseKind.Unknown Then
                 Throw New InvalidOperationException(
                 "Activation server returned an unsupported license kind.")
             End If

@@ -111,13 +111,13 @@ Public NotInheritable Class SilaDocumentLinkService
                 Dim orderState = SilaOrderWorkflowSql.ToInt(order("OrderState"))
                 ' Draft blocks only sources whose book is an order type. Closed and Canceled block
                 ' any source.
-                If VelratoOrderWorkflowChain.IsOrderType(book(source.DocType).BookType) AndAlso orderState = CInt(SilaOrderWorkflowState.Draft) Then
+                If VelratoOrderWorkflowChain.IsOrderType(book(source.DocType).BookType) AndAlso orderState = CInt(SilaOrderState.Draft) Then
                     result.Problems.Add("الأمر لم يُؤكَّد بعد؛ أكّد الأمر أولًا.")
                 End If
-                If orderState = CInt(SilaOrderWorkflowState.Closed) Then
+                If orderState = CInt(SilaOrderState.Closed) Then
                     result.Problems.Add("الأمر مغلق؛ أعد فتحه أولًا.")
                 End If
-                If orderState = CInt(SilaOrderWorkflowState.Canceled) Then
+                If orderState = CInt(SilaOrderState.Cancelled) Then
                     result.Problems.Add("الأمر ملغى.")
                 End If
             End If

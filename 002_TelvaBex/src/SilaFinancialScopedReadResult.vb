@@ -13,9 +13,9 @@ Public NotInheritable Class SilaFinancialScopedReadResult
         _reasonCode = If(reasonCodeValue, "")
         _message = If(messageValue, "")
         _scopeLabel = If(scopeLabelValue, "")
-        ' The package is kept only for Success and dropped for any other state, even if one was
+        ' The package is kept only for Complete and dropped for any other state, even if one was
         ' passed. Package is Nothing unless the read succeeded.
-        _package = If(stateValue = SilaFinancialReadState.Success, packageValue, Nothing)
+        _package = If(stateValue = SilaFinancialReadState.Complete, packageValue, Nothing)
     End Sub
 
     Public ReadOnly Property State As SilaFinancialReadState

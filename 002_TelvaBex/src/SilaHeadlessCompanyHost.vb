@@ -272,12 +272,12 @@ Friend NotInheritable Class SilaHeadlessCompanyHost
                 Return "تعذر تأكيد ترخيص هذه الشركة دون اتصال."
             End If
             Dim license As SilaLocalLicenseInitializationResult = SilaActivationRuntime.EnsureLocalLicenseInitialized(False, Nothing, False)
-            If license.Status = SilaLocalLicenseStatus.Success Then Return String.Empty
+            If license.Status = SilaLocalLicenseInitializationStatus.Ready Then Return String.Empty
             ' The local licence is tried once more after a 500 ms pause, with the first argument
             ' changed to True.
             Thread.Sleep(500)
             license = SilaActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
-            If license.Status = SilaLocalLicenseStatus.Success Then Return String.Empty
+            If license.Status = SilaLocalLicenseInitializationStatus.Ready Then Return String.Empty
             If SilaBranchStartupIdentity.MayUseGrant(license) AndAlso BranchGrantAllows() Then Return String.Empty
             Return If(String.IsNullOrWhiteSpace(license.Message), license.Status.ToString(), license.Message)
         Catch ex As Exception
@@ -396,7 +396,7 @@ Friend NotInheritable Class SilaHeadlessCompanyHost
                      End Sub)
         End If
         Dim result As SilaLocalLicenseInitializationResult = SilaActivationRuntime.EnsureLocalLicenseInitialized(True, licenseWork, True)
-        If result.Status = SilaLocalLicenseStatus.Success Then
+        If result.Status = SilaLocalLicenseInitializationStatus.Ready Then
             _licenseMisses = 0
             If Not _localCopyOnly Then
                 Try

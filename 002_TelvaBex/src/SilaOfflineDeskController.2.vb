@@ -86,7 +86,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
             Dim loaded = VelratoOfflineSnapshot.Load(acquired, _userNo)
             ' A snapshot saved for another user number counts as missing, the same as a failed or
             ' empty load.
-            If loaded.Status <> SilaOfflineSnapshotStatus.Ok OrElse loaded.Snapshot Is Nothing OrElse
+            If loaded.Status <> VelratoOfflineSnapshotLoadStatus.Ok OrElse loaded.Snapshot Is Nothing OrElse
                loaded.Snapshot.UserNo <> _userNo Then
                 _status = SilaDeskOpenStatus.NoSnapshot
                 Return

@@ -63,7 +63,7 @@ Partial Public NotInheritable Class SilaWebPrints
                 ' can display them. Other keys fail on hard errors.
                 Dim ownData = key = "financial_diagnostics"
                 Dim scoped = SilaFinancialStatementsScopedRead.ReadDraftReadOnly(request, scope, issueId, ownData)
-                If scoped.State <> SilaFinancialScopedReadState.Success OrElse scoped.Package Is Nothing OrElse (scoped.Package.HasHardErrors AndAlso Not ownData) Then
+                If scoped.State <> SilaFinancialReadState.Complete OrElse scoped.Package Is Nothing OrElse (scoped.Package.HasHardErrors AndAlso Not ownData) Then
                     Throw New InvalidOperationException(If(scoped.Message <> "", scoped.Message, "لم تكتمل قراءة القوائم المالية الأصلية."))
                 End If
                 statement = scoped.Package

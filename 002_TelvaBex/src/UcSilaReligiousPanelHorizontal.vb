@@ -256,7 +256,7 @@ Partial Public Class UcSilaReligiousPanelHorizontal
 
         For Each occasion In If(occasions, Linq.Enumerable.Empty(Of SilaReligiousOccasion)())
             If occasion Is Nothing OrElse String.IsNullOrWhiteSpace(occasion.CaptionAr) OrElse IsRedundantWeekdayOccasion(occasion) Then Continue For
-            Dim noticeText = occasion.CaptionAr & If(occasion.Status = SilaReligiousSourceStatus.Expected, " — متوقع، بانتظار الإعلان الرسمي", String.Empty)
+            Dim noticeText = occasion.CaptionAr & If(occasion.Status = SilaReligiousHijriStatus.Expected, " — متوقع، بانتظار الإعلان الرسمي", String.Empty)
             notices.Add(New KeyValuePair(Of Integer, String)(occasion.Priority, noticeText))
         Next
 

@@ -209,7 +209,7 @@ Public NotInheritable Class SilaReligiousSchedulePlanner
         If occursAt < rangeStart OrElse occursAt >= rangeEnd Then Return
         For Each occasion In VelratoReligiousContentService.ResolveOccasions(package, dateValue)
             Dim caption = occasion.CaptionAr
-            If occasion.Status = SilaReligiousOccasionStatus.Predicted Then caption &= " — متوقع، بانتظار الإعلان الرسمي"
+            If occasion.Status = SilaReligiousHijriStatus.Expected Then caption &= " — متوقع، بانتظار الإعلان الرسمي"
             ' Predicted occasions are still listed, but with CanSendDefinitiveNotification False
             ' they are never chosen for delivery.
             target.Add(New SilaReligiousScheduledEvent() With {

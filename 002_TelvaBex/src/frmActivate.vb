@@ -786,7 +786,7 @@ Public Class frmActivate
                             ' If the saved licence cannot be loaded, this throws
                             ' InvalidOperationException. Its message reaches the user through the
                             ' catch below.
-                            If VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False).Status <> VelratoLicenseWorkStatus.Success Then
+                            If VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False).Status <> SilaLocalLicenseInitializationStatus.Ready Then
                                 Throw New InvalidOperationException("تعذر اعتماد بيانات التفعيل المحلية بعد حفظها بصورة موثوقة.")
                             End If
                         End Sub)

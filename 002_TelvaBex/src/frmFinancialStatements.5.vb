@@ -90,7 +90,7 @@ Partial Public Class FrmFinancialStatements
                                                       Return VelratoFinancialStatementsService.GetStatementPackageScoped(
                                                           request, selectedBranch, connectionString, _Lang, scope)
                                                   End Function)
-                If scopedResult.State = VelratoFinancialScopedReadState.Available AndAlso scopedResult.Package IsNot Nothing Then
+                If scopedResult.State = SilaFinancialReadState.Complete AndAlso scopedResult.Package IsNot Nothing Then
                     _currentScope = scope
                     _currentScopeSource = connectionString
                     _currentPackage = scopedResult.Package
