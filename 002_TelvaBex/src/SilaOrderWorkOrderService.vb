@@ -48,7 +48,7 @@ Public NotInheritable Class SilaOrderWorkOrderService
         SilaOrderWorkflowSql.RequireTransaction(connection, transaction)
         If Not VelratoOrderWorkflowSettings.WorkOrdersActive(connection, transaction) OrElse Not LinkColumnsReady(connection, transaction) Then Return 0L
         Dim book = VelratoOrderWorkflowSettings.ReadBook(connection, transaction, orderSheet)
-        If Not book.Exists OrElse Not book.InWorkflow OrElse book.BookType <> SilaDocumentKind.CustomerSaleOrder Then Return 0L
+        If Not book.Exists OrElse Not book.InWorkflow OrElse book.BookType <> VelratoOrderWorkflowChain.SalesOrderType Then Return 0L
         Dim existing = FindForOrder(connection, transaction, orderSheet, orderFatoraId)
         If existing > 0 Then Return existing
 

@@ -108,7 +108,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
 
     Private Shared Function ReadAccountReport(request As SilaScopedAccountBalanceRequest,
                                               selection As SilaAccountBalanceReportSelection) As SilaAccountBalanceReportResult
-        If request Is Nothing OrElse request.CaptureState <> SilaScopedCaptureState.Captured Then Return FailedAccountReport(request)
+        If request Is Nothing OrElse request.CaptureState <> SilaScopedAccountBalanceState.Complete Then Return FailedAccountReport(request)
         Try
             Using connection As New SqlConnection(request.Source)
                 connection.Open()
@@ -133,7 +133,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
         ' The HOLDLOCK hints below keep rows stable only inside a serializable transaction on this
         ' same connection, so anything else is refused.
         If request Is Nothing OrElse selection Is Nothing OrElse
-           request.CaptureState <> SilaScopedCaptureState.Captured OrElse
+           request.CaptureState <> SilaScopedAccountBalanceState.Complete OrElse
            connection Is Nothing OrElse transaction Is Nothing OrElse
            Not Object.ReferenceEquals(transaction.Connection, connection) OrElse
            transaction.IsolationLevel <> IsolationLevel.Serializable Then
