@@ -72,7 +72,7 @@ Partial Public Class FrmFatora
         Task.Run(New Action(Sub() VelratoCustomerScreen.Instance.TriggerTick()))
         QueueApprovalLeftoverScan()
         If _invoiceOpeningWatch IsNot Nothing AndAlso Not IsDisposed AndAlso Not Disposing Then
-            VelratoWorkspacePerformanceTrace.Write(
+            SilaWorkspacePerformanceTrace.Write(
                 "invoice.open.ready",
                 Name,
                 "elapsedMs=" & _invoiceOpeningWatch.ElapsedMilliseconds.ToString(System.Globalization.CultureInfo.InvariantCulture) &

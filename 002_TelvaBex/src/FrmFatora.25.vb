@@ -37,7 +37,7 @@ Partial Public Class FrmFatora
         Dim sinceLast As String = ((now - _entryGapLast) * frequency).ToString("0.###", CultureInfo.InvariantCulture)
         Dim sinceStart As String = ((now - _entryGapStart) * frequency).ToString("0.###", CultureInfo.InvariantCulture)
         _entryGapLast = now
-        Call VelratoWorkspacePerformanceTrace.Write(
+        Call SilaWorkspacePerformanceTrace.Write(
             "invoice.entry.steps",
             "FrmFatora",
             "operation=" & _entryGapOperation &

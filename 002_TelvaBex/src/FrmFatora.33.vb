@@ -483,7 +483,7 @@ Partial Public Class FrmFatora
                     Dim ApprovePosting = Stopwatch.StartNew()
                     If Not RefreshInvoiceCommissionsBeforePosting() Then Return False
                     ApprovePosting.Stop()
-                    VelratoWorkspacePerformanceTrace.Write(
+                    SilaWorkspacePerformanceTrace.Write(
                         "invoice.approve.commissions",
                         "FrmFatora",
                         "elapsedMs=" & ApprovePosting.ElapsedMilliseconds.ToString(CultureInfo.InvariantCulture))
@@ -508,14 +508,14 @@ Partial Public Class FrmFatora
                     Dim headerTrace = Stopwatch.StartNew()
                     EditTblFatora(0, True)
                     headerTrace.Stop()
-                    VelratoWorkspacePerformanceTrace.Write(
+                    SilaWorkspacePerformanceTrace.Write(
                         "invoice.approve.header",
                         "FrmFatora",
                         "elapsedMs=" & headerTrace.ElapsedMilliseconds.ToString(CultureInfo.InvariantCulture))
                     Dim journalTrace = Stopwatch.StartNew()
                     SaveTblQaid()
                     journalTrace.Stop()
-                    VelratoWorkspacePerformanceTrace.Write(
+                    SilaWorkspacePerformanceTrace.Write(
                         "invoice.approve.journal",
                         "FrmFatora",
                         "elapsedMs=" & journalTrace.ElapsedMilliseconds.ToString(CultureInfo.InvariantCulture))

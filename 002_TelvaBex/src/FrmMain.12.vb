@@ -439,7 +439,7 @@ Partial Public Class FrmMain
     Friend Sub CancelWorkspacePendingOperations()
         StopWorkspaceCommandAdoption()
         SilaWorkspaceActiveLoadScheduler.CancelAll()
-        VelratoWorkspacePerformanceTrace.StopUiMonitoring()
+        SilaWorkspacePerformanceTrace.StopUiMonitoring()
 
         For Each frm In _workspaceModuleForms.ToArray()
             Dim lifecycle = TryCast(frm, ISilaWorkspaceModuleLifecycle)

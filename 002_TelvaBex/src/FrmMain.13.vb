@@ -219,7 +219,7 @@ Partial Public Class FrmMain
     Private Sub EnsureWorkspaceHomeTab()
         If Not UseVelratoWorkspace OrElse IsDisposed Then Exit Sub
 
-        VelratoWorkspacePerformanceTrace.StartUiMonitoring(Me)
+        SilaWorkspacePerformanceTrace.StartUiMonitoring(Me)
         If XtraTabbedMdiManager1 IsNot Nothing AndAlso Not ReferenceEquals(XtraTabbedMdiManager1.MdiParent, Me) Then
             XtraTabbedMdiManager1.MdiParent = Me
         End If
@@ -357,8 +357,8 @@ Partial Public Class FrmMain
             If Not keepsCurrentOwner Then ActivateWorkspaceModuleView(root)
         Finally
             selectionWatch.Stop()
-            VelratoWorkspacePerformanceTrace.Write("navigation.select", selectionTrace, $"durationMs={selectionWatch.ElapsedMilliseconds}")
-            VelratoWorkspacePerformanceTrace.WriteResourceSnapshot("navigation.select.resources", selectionTrace)
+            SilaWorkspacePerformanceTrace.Write("navigation.select", selectionTrace, $"durationMs={selectionWatch.ElapsedMilliseconds}")
+            SilaWorkspacePerformanceTrace.WriteResourceSnapshot("navigation.select.resources", selectionTrace)
             _workspaceSynchronizingSelection = False
         End Try
     End Sub

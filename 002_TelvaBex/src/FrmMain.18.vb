@@ -370,7 +370,7 @@ Partial Public Class FrmMain
         End If
 
         SilaScreenLayoutMenuHelper.Start()
-        VelratoWorkspacePerformanceTrace.SetMainFormForMonitoring(Me)
+        SilaWorkspacePerformanceTrace.SetMainFormForMonitoring(Me)
 
         ' In the Uninitialized state, Load only starts the layout menu helper and monitoring.
         If _shellDisplayState <> SilaMainShellDisplayState.Uninitialized Then

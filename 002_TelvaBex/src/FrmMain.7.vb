@@ -199,7 +199,7 @@ Partial Public Class FrmMain
         ' told apart.
         _workspaceCatalogAuditIssues = issues.ToArray()
         For Each auditIssue In _workspaceCatalogAuditIssues
-            VelratoWorkspacePerformanceTrace.Write("catalog_audit", "Workspace",
+            SilaWorkspacePerformanceTrace.Write("catalog_audit", "Workspace",
                                                 "generation=" & VelratoSessionContext.Current.Generation.ToString() & ";" & auditIssue)
         Next
     End Sub

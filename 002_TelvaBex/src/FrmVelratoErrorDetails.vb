@@ -121,7 +121,7 @@ Partial Public Class FrmVelratoErrorDetails
             Sub()
                 If Not dialog.IsDisposed Then
                     AlignNativeOptions()
-                    VelratoWorkspacePerformanceTrace.RecordProblemDialogWithSeverity(
+                    SilaWorkspacePerformanceTrace.RecordProblemDialogWithSeverity(
                         dialog, dialog.Owner, _message, _record.Reference, _severity)
                 End If
             End Sub)

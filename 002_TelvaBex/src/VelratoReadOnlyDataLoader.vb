@@ -85,7 +85,7 @@ Public Module VelratoReadOnlyDataLoader
 
         If perfWatch IsNot Nothing Then
             perfWatch.Stop()
-            VelratoWorkspacePerformanceTrace.WriteSlowSqlIfSlow("ReadOnlyLoader", perfWatch.ElapsedMilliseconds, CountResultRows(dt), perfCaller)
+            SilaWorkspacePerformanceTrace.WriteSlowSqlIfSlow("ReadOnlyLoader", perfWatch.ElapsedMilliseconds, CountResultRows(dt), perfCaller)
         End If
         Return dt
     End Function
@@ -473,7 +473,7 @@ Public Module VelratoReadOnlyDataLoader
 
         If perfWatch IsNot Nothing Then
             perfWatch.Stop()
-            VelratoWorkspacePerformanceTrace.WriteSlowSqlIfSlow("ReadOnlyLoader", perfWatch.ElapsedMilliseconds, CountResultRows(result), perfCaller)
+            SilaWorkspacePerformanceTrace.WriteSlowSqlIfSlow("ReadOnlyLoader", perfWatch.ElapsedMilliseconds, CountResultRows(result), perfCaller)
         End If
         Return result
     End Function
@@ -536,7 +536,7 @@ Public Module VelratoReadOnlyDataLoader
             ' The trace is written on success and on failure, always with a row count of 0.
             If perfWatch IsNot Nothing Then
                 perfWatch.Stop()
-                VelratoWorkspacePerformanceTrace.WriteSlowSqlIfSlow("ReadOnlyLoader", perfWatch.ElapsedMilliseconds, 0, perfCaller)
+                SilaWorkspacePerformanceTrace.WriteSlowSqlIfSlow("ReadOnlyLoader", perfWatch.ElapsedMilliseconds, 0, perfCaller)
             End If
         End Try
     End Function
@@ -586,7 +586,7 @@ Public Module VelratoReadOnlyDataLoader
 
         If perfWatch IsNot Nothing Then
             perfWatch.Stop()
-            VelratoWorkspacePerformanceTrace.WriteSlowSqlIfSlow("ReadOnlyLoader", perfWatch.ElapsedMilliseconds, CountResultRows(results), perfCaller)
+            SilaWorkspacePerformanceTrace.WriteSlowSqlIfSlow("ReadOnlyLoader", perfWatch.ElapsedMilliseconds, CountResultRows(results), perfCaller)
         End If
         Return results
     End Function
@@ -965,7 +965,7 @@ Public Module VelratoReadOnlyDataLoader
                         token.ThrowIfCancellationRequested()
                         If perfWatch IsNot Nothing Then
                             perfWatch.Stop()
-                            VelratoWorkspacePerformanceTrace.WriteSlowSqlIfSlow("ReadOnlyLoader", perfWatch.ElapsedMilliseconds, CountResultRows(result), perfCaller)
+                            SilaWorkspacePerformanceTrace.WriteSlowSqlIfSlow("ReadOnlyLoader", perfWatch.ElapsedMilliseconds, CountResultRows(result), perfCaller)
                         End If
                         Return result
                     End Using
@@ -1241,7 +1241,7 @@ Public Module VelratoReadOnlyDataLoader
 
         If perfWatch IsNot Nothing Then
             perfWatch.Stop()
-            VelratoWorkspacePerformanceTrace.WriteSlowSqlIfSlow("ReadOnlyLoader", perfWatch.ElapsedMilliseconds, dt.Rows.Count, perfCaller)
+            SilaWorkspacePerformanceTrace.WriteSlowSqlIfSlow("ReadOnlyLoader", perfWatch.ElapsedMilliseconds, dt.Rows.Count, perfCaller)
         End If
         Return dt
     End Function
@@ -1327,7 +1327,7 @@ Public Module VelratoReadOnlyDataLoader
         cancellationToken.ThrowIfCancellationRequested()
         If perfWatch IsNot Nothing Then
             perfWatch.Stop()
-            VelratoWorkspacePerformanceTrace.WriteSlowSqlIfSlow("ReadOnlyLoader", perfWatch.ElapsedMilliseconds, CountResultRows(results), perfCaller)
+            SilaWorkspacePerformanceTrace.WriteSlowSqlIfSlow("ReadOnlyLoader", perfWatch.ElapsedMilliseconds, CountResultRows(results), perfCaller)
         End If
         Return results
     End Function
@@ -1375,7 +1375,7 @@ Public Module VelratoReadOnlyDataLoader
         cancellationToken.ThrowIfCancellationRequested()
         If perfWatch IsNot Nothing Then
             perfWatch.Stop()
-            VelratoWorkspacePerformanceTrace.WriteSlowSqlIfSlow("ReadOnlyLoader", perfWatch.ElapsedMilliseconds, CountResultRows(results), perfCaller)
+            SilaWorkspacePerformanceTrace.WriteSlowSqlIfSlow("ReadOnlyLoader", perfWatch.ElapsedMilliseconds, CountResultRows(results), perfCaller)
         End If
         Return results
     End Function
@@ -1489,7 +1489,7 @@ Public Module VelratoReadOnlyDataLoader
 
         If perfWatch IsNot Nothing Then
             perfWatch.Stop()
-            VelratoWorkspacePerformanceTrace.WriteSlowSqlIfSlow("ReadOnlyLoader", perfWatch.ElapsedMilliseconds, CountResultRows(result), perfCaller)
+            SilaWorkspacePerformanceTrace.WriteSlowSqlIfSlow("ReadOnlyLoader", perfWatch.ElapsedMilliseconds, CountResultRows(result), perfCaller)
         End If
         Return result
     End Function

@@ -72,7 +72,7 @@ Public NotInheritable Class VelratoWorkspaceIdleAutoLoadCoordinator
         ' slow-cancel report never run while the lock is held.
         CancelOnly(previousCancellation, previousRequest)
 
-        VelratoWorkspacePerformanceTrace.Write("idle_auto.scheduled", request.ModuleKey,
+        SilaWorkspacePerformanceTrace.Write("idle_auto.scheduled", request.ModuleKey,
                                             "delayMs=" & CInt(VelratoWorkspacePerformanceOptions.AnalyticsIdleDelay.TotalMilliseconds).ToString())
         ' The returned task is not awaited. RunScheduledAsync catches every exception and always
         ' disposes its source.
@@ -280,7 +280,7 @@ Public NotInheritable Class VelratoWorkspaceIdleAutoLoadCoordinator
             _requestVersion += 1
         End SyncLock
         CancelOnly(cancellation, request)
-        VelratoWorkspacePerformanceTrace.Write("idle_auto.cancel", moduleKey, "reason=" & reason)
+        SilaWorkspacePerformanceTrace.Write("idle_auto.cancel", moduleKey, "reason=" & reason)
     End Sub
 
     Private Shared Sub CancelOnly(cancellation As CancellationTokenSource,
@@ -317,7 +317,7 @@ Public NotInheritable Class VelratoWorkspaceIdleAutoLoadCoordinator
                 _healthState = VelratoWorkspaceAutoLoadHealthState.OnDemandForSession
             End If
         End SyncLock
-        VelratoWorkspacePerformanceTrace.Write("idle_auto.slow", "Workspace",
+        SilaWorkspacePerformanceTrace.Write("idle_auto.slow", "Workspace",
                                             "kind=" & kind & ";durationMs=" & elapsedMilliseconds.ToString())
         If demote Then
             CancelAll()
@@ -350,7 +350,7 @@ Public NotInheritable Class VelratoWorkspaceIdleAutoLoadCoordinator
                 End SyncLock
             End If
         Catch ex As Exception
-            VelratoWorkspacePerformanceTrace.Write("idle_auto.health_save_failed", "Workspace",
+            SilaWorkspacePerformanceTrace.Write("idle_auto.health_save_failed", "Workspace",
                                                 "exception=" & ex.GetType().Name)
         End Try
     End Sub
@@ -392,14 +392,14 @@ Public NotInheritable Class VelratoWorkspaceIdleAutoLoadCoordinator
             If request.OnStarting IsNot Nothing Then
                 request.OnStarting.Invoke()
             End If
-            VelratoWorkspacePerformanceTrace.Write("idle_auto.start", request.ModuleKey, "scope=Summary,VisibleChart")
+            SilaWorkspacePerformanceTrace.Write("idle_auto.start", request.ModuleKey, "scope=Summary,VisibleChart")
 
             Dim summaryStage = Await request.LoadSummaryAndVisibleChartAsync.Invoke(cancellation.Token)
             ' The staleness check comes before the result check, so a superseded run is traced as
             ' canceled rather than incomplete.
             EnsureCurrent(request, version, cancellation)
             If summaryStage <> SilaWorkspaceIdleAutoLoadStageResult.Committed Then
-                VelratoWorkspacePerformanceTrace.Write("idle_auto.incomplete", request.ModuleKey, "scope=Summary,VisibleChart")
+                SilaWorkspacePerformanceTrace.Write("idle_auto.incomplete", request.ModuleKey, "scope=Summary,VisibleChart")
                 Return
             End If
 
@@ -407,24 +407,24 @@ Public NotInheritable Class VelratoWorkspaceIdleAutoLoadCoordinator
                 ' This pause separates the two stages and still honours cancellation.
                 Await Task.Delay(ProgressivePauseMilliseconds, cancellation.Token)
                 EnsureCurrent(request, version, cancellation)
-                VelratoWorkspacePerformanceTrace.Write("idle_auto.stage", request.ModuleKey, "scope=MovementFirstPage")
+                SilaWorkspacePerformanceTrace.Write("idle_auto.stage", request.ModuleKey, "scope=MovementFirstPage")
                 Dim movementStage = Await request.LoadMovementFirstPageAsync.Invoke(cancellation.Token)
                 EnsureCurrent(request, version, cancellation)
                 If movementStage <> SilaWorkspaceIdleAutoLoadStageResult.Committed Then
-                    VelratoWorkspacePerformanceTrace.Write("idle_auto.incomplete", request.ModuleKey, "scope=MovementFirstPage")
+                    SilaWorkspacePerformanceTrace.Write("idle_auto.incomplete", request.ModuleKey, "scope=MovementFirstPage")
                     Return
                 End If
             End If
 
             If Not TryMarkCompleted(request, version, cancellation, contextKey) Then
-                VelratoWorkspacePerformanceTrace.Write("idle_auto.incomplete", request.ModuleKey, "scope=Completion")
+                SilaWorkspacePerformanceTrace.Write("idle_auto.incomplete", request.ModuleKey, "scope=Completion")
                 Return
             End If
-            VelratoWorkspacePerformanceTrace.Write("idle_auto.complete", request.ModuleKey, contextKey)
+            SilaWorkspacePerformanceTrace.Write("idle_auto.complete", request.ModuleKey, contextKey)
         Catch ex As OperationCanceledException
-            VelratoWorkspacePerformanceTrace.Write("idle_auto.canceled", request.ModuleKey, Nothing)
+            SilaWorkspacePerformanceTrace.Write("idle_auto.canceled", request.ModuleKey, Nothing)
         Catch ex As Exception
-            VelratoWorkspacePerformanceTrace.Write("idle_auto.failed", request.ModuleKey,
+            SilaWorkspacePerformanceTrace.Write("idle_auto.failed", request.ModuleKey,
                                                 "exception=" & ex.GetType().Name)
         Finally
             SyncLock SyncRoot

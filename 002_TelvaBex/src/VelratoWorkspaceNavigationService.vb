@@ -71,7 +71,7 @@ Public NotInheritable Class VelratoWorkspaceNavigationService
             Dim existing As Form = Nothing
             If TryGet(normalizedKey, existing) Then
                 timer.Stop()
-                VelratoWorkspacePerformanceTrace.Write("navigation.reuse", normalizedKey, "durationMs=" & timer.ElapsedMilliseconds.ToString())
+                SilaWorkspacePerformanceTrace.Write("navigation.reuse", normalizedKey, "durationMs=" & timer.ElapsedMilliseconds.ToString())
                 Return existing
             End If
 
@@ -82,11 +82,11 @@ Public NotInheritable Class VelratoWorkspaceNavigationService
 
             Register(normalizedKey, created)
             timer.Stop()
-            VelratoWorkspacePerformanceTrace.Write("navigation.create", normalizedKey, "durationMs=" & timer.ElapsedMilliseconds.ToString())
+            SilaWorkspacePerformanceTrace.Write("navigation.create", normalizedKey, "durationMs=" & timer.ElapsedMilliseconds.ToString())
             Return created
         Catch ex As Exception
             timer.Stop()
-            VelratoWorkspacePerformanceTrace.Write("navigation.failed", normalizedKey, "durationMs=" & timer.ElapsedMilliseconds.ToString() & ";exception=" & ex.GetType().Name)
+            SilaWorkspacePerformanceTrace.Write("navigation.failed", normalizedKey, "durationMs=" & timer.ElapsedMilliseconds.ToString() & ";exception=" & ex.GetType().Name)
             Throw
         End Try
     End Function

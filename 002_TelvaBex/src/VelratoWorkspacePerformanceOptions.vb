@@ -55,8 +55,8 @@ Public NotInheritable Class VelratoWorkspacePerformanceOptions
             _enablePerformanceTrace = value
 
             If value Then
-                VelratoWorkspacePerformanceTrace.StartWriterIfEnabled()
-                VelratoWorkspacePerformanceTrace.StartUiMonitoringFromMainForm()
+                SilaWorkspacePerformanceTrace.StartWriterIfEnabled()
+                SilaWorkspacePerformanceTrace.StartUiMonitoringFromMainForm()
             End If
         End Set
     End Property
@@ -86,7 +86,7 @@ Public NotInheritable Class VelratoWorkspacePerformanceOptions
         ' These run before EnablePerformanceTrace = True, whose setter starts the writer and UI
         ' monitoring.
         _captureScreenshots = captureScreenshots
-        VelratoWorkspacePerformanceTrace.ResetRecordingSession()
+        SilaWorkspacePerformanceTrace.ResetRecordingSession()
         EnablePerformanceTrace = True
     End Sub
 
@@ -115,7 +115,7 @@ Public NotInheritable Class VelratoWorkspacePerformanceOptions
         End If
 
         If Not _enablePerformanceTrace Then
-            VelratoWorkspacePerformanceTrace.StopRecordingTimers()
+            SilaWorkspacePerformanceTrace.StopRecordingTimers()
         End If
     End Sub
 

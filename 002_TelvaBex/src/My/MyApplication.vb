@@ -49,7 +49,7 @@ Namespace My
                 Return
             End If
 
-            VelratoWorkspacePerformanceTrace.WriteCrash(e.Exception)
+            SilaWorkspacePerformanceTrace.WriteCrash(e.Exception)
             If SilaHeadlessCompanyHost.IsHeadless Then
                 VelratoFailureDiagnostics.Capture(e.Exception, "Unhandled.Headless", "", Nothing)
             Else
