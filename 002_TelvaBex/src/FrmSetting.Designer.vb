@@ -241,17 +241,17 @@ Partial Class FrmSetting
         LabelControl17 = New DevExpress.XtraEditors.LabelControl()
         HomeAssistantURL = New DevExpress.XtraEditors.TextEdit()
         LabelControl25 = New DevExpress.XtraEditors.LabelControl()
-        VelratoAiApiKey = New DevExpress.XtraEditors.TextEdit()
-        LabelVelratoAiProvider = New DevExpress.XtraEditors.LabelControl()
-        VelratoAiProvider = New DevExpress.XtraEditors.ComboBoxEdit()
-        LabelVelratoAiModel = New DevExpress.XtraEditors.LabelControl()
-        VelratoAiModel = New DevExpress.XtraEditors.TextEdit()
-        LabelVelratoAiAgentMode = New DevExpress.XtraEditors.LabelControl()
-        VelratoAiAgentMode = New DevExpress.XtraEditors.ComboBoxEdit()
-        LabelVelratoAiReadonlySqlMode = New DevExpress.XtraEditors.LabelControl()
-        VelratoAiReadonlySqlMode = New DevExpress.XtraEditors.ComboBoxEdit()
-        LabelVelratoAiStatusCaption = New DevExpress.XtraEditors.LabelControl()
-        LabelVelratoAiStatus = New DevExpress.XtraEditors.LabelControl()
+        SilaAiApiKey = New DevExpress.XtraEditors.TextEdit()
+        LabelSilaAiProvider = New DevExpress.XtraEditors.LabelControl()
+        SilaAiProvider = New DevExpress.XtraEditors.ComboBoxEdit()
+        LabelSilaAiModel = New DevExpress.XtraEditors.LabelControl()
+        SilaAiModel = New DevExpress.XtraEditors.TextEdit()
+        LabelSilaAiAgentMode = New DevExpress.XtraEditors.LabelControl()
+        SilaAiAgentMode = New DevExpress.XtraEditors.ComboBoxEdit()
+        LabelSilaAiReadonlySqlMode = New DevExpress.XtraEditors.LabelControl()
+        SilaAiReadonlySqlMode = New DevExpress.XtraEditors.ComboBoxEdit()
+        LabelSilaAiStatusCaption = New DevExpress.XtraEditors.LabelControl()
+        LabelSilaAiStatus = New DevExpress.XtraEditors.LabelControl()
         LabelControl28 = New DevExpress.XtraEditors.LabelControl()
         SMSApiKey = New DevExpress.XtraEditors.TextEdit()
         LabelControl27 = New DevExpress.XtraEditors.LabelControl()
@@ -275,7 +275,7 @@ Partial Class FrmSetting
         LabelPerfStatus = New DevExpress.XtraEditors.LabelControl()
         TogglePerfScreenshots = New DevExpress.XtraEditors.ToggleSwitch()
         PerformanceStatusTimer = New System.Windows.Forms.Timer(components)
-        Dim editors() As DevExpress.XtraEditors.BaseEdit = {DisplayDecimalsQuantity, DisplayDecimalsAmount, DisplayDecimalsCost, DisplayDecimalsPrice, DisplayDecimalsRate, DisplayDecimalsPercent, ProgGroupName, ProgGroupNo, YearStartDate, CurrName, CurrID, DefultUnity, WorkHouer, EventTime, defult_lang, BackupPath, BackupDailyTime, BackupIntervalHours, BackupKeepDays, StopAutoBackup, AllowLocalUpdate, StopAutoClose, SendDiagnosticsToVelrato, AutoUpdateCheck, ReminderDefaultLeadMinutes, CalendarReminders, ReminderSound, ReminderNotifyAllUsers, ChFatoraLiveEnter, ChFatoraBarcode, SearchWithOutEnter, ChSmartItemSearch, AlowRepeateItem, StopAutoSelectUnity, ShowMaxUnityKmia, ShowAlbaad, HideFatoraDetails, AllowTaqreep, NewAfterSave, ShowSadadForm, ConvertFatoraWithSameDate, SetMandobSarNisbaPay, SetNisbaTreeByFatora, TempCardMasrofNisba, PrintAfterSave, PrintFatoraDirect, HideFatoraQR, HideTreeMelsavel, GroupTalabyaPrinter, CostAsSarShra, SkipSetItemOrHesabMelsavel, SkipCheackItemMelsavel, AllowGift, AutoFatoraTempShra, EnterFatoraGarmetra, ManufacturingEffectiveCorrectionToggle, OrderWorkflowToggle, OrderApprovalLimitEditor, PurchaseVarianceEditor, OrderReceiptBookName, OrderReceiptBookID, OrderIssueBookName, OrderIssueBookID, UseCostCentersToggle, UseBranchesToggle, UseProjectsToggle, EnterProjectToggle, UseItemExpiryDatesToggle, EnterTreeCost, ShowTreeAsTreeCost, HospitalAutoRoomInvoiceToggle, HospitalStructuredPrescriptionToggle, HospitalPharmacySheetName, HospitalOverdueMinutesSpin, HospitalAdmissionFeeName, CasherPrinter, CodePrinter, PaperType, CodeLabelSize, MezanCode, BarcodeReaderImagePath, CashierAgentToggle, TogglePerfScreenshots, SystemType, TreeType, TreeJardType, SystemEdit_Resturant, SystemEdit_Car, SystemEdit_Service, SystemEdit_Gartefen, SystemEdit_Welvezo, SystemEdit_PelteZa, SystemEdit_Marble, ActivityChoice, OfflineWorkToggle, CloudMailboxToggle, BioTimeServerType, BioTimeVersion, BioTimeUrl, TOKEN, HomeAssistantURL, VelratoAiApiKey, VelratoAiProvider, VelratoAiModel, VelratoAiAgentMode, VelratoAiReadonlySqlMode, SMSApiKey, SMSSecretKey, SMSCallerID, txt_msg}
+        Dim editors() As DevExpress.XtraEditors.BaseEdit = {DisplayDecimalsQuantity, DisplayDecimalsAmount, DisplayDecimalsCost, DisplayDecimalsPrice, DisplayDecimalsRate, DisplayDecimalsPercent, ProgGroupName, ProgGroupNo, YearStartDate, CurrName, CurrID, DefultUnity, WorkHouer, EventTime, defult_lang, BackupPath, BackupDailyTime, BackupIntervalHours, BackupKeepDays, StopAutoBackup, AllowLocalUpdate, StopAutoClose, SendDiagnosticsToVelrato, AutoUpdateCheck, ReminderDefaultLeadMinutes, CalendarReminders, ReminderSound, ReminderNotifyAllUsers, ChFatoraLiveEnter, ChFatoraBarcode, SearchWithOutEnter, ChSmartItemSearch, AlowRepeateItem, StopAutoSelectUnity, ShowMaxUnityKmia, ShowAlbaad, HideFatoraDetails, AllowTaqreep, NewAfterSave, ShowSadadForm, ConvertFatoraWithSameDate, SetMandobSarNisbaPay, SetNisbaTreeByFatora, TempCardMasrofNisba, PrintAfterSave, PrintFatoraDirect, HideFatoraQR, HideTreeMelsavel, GroupTalabyaPrinter, CostAsSarShra, SkipSetItemOrHesabMelsavel, SkipCheackItemMelsavel, AllowGift, AutoFatoraTempShra, EnterFatoraGarmetra, ManufacturingEffectiveCorrectionToggle, OrderWorkflowToggle, OrderApprovalLimitEditor, PurchaseVarianceEditor, OrderReceiptBookName, OrderReceiptBookID, OrderIssueBookName, OrderIssueBookID, UseCostCentersToggle, UseBranchesToggle, UseProjectsToggle, EnterProjectToggle, UseItemExpiryDatesToggle, EnterTreeCost, ShowTreeAsTreeCost, HospitalAutoRoomInvoiceToggle, HospitalStructuredPrescriptionToggle, HospitalPharmacySheetName, HospitalOverdueMinutesSpin, HospitalAdmissionFeeName, CasherPrinter, CodePrinter, PaperType, CodeLabelSize, MezanCode, BarcodeReaderImagePath, CashierAgentToggle, TogglePerfScreenshots, SystemType, TreeType, TreeJardType, SystemEdit_Resturant, SystemEdit_Car, SystemEdit_Service, SystemEdit_Gartefen, SystemEdit_Welvezo, SystemEdit_PelteZa, SystemEdit_Marble, ActivityChoice, OfflineWorkToggle, CloudMailboxToggle, BioTimeServerType, BioTimeVersion, BioTimeUrl, TOKEN, HomeAssistantURL, SilaAiApiKey, SilaAiProvider, SilaAiModel, SilaAiAgentMode, SilaAiReadonlySqlMode, SMSApiKey, SMSSecretKey, SMSCallerID, txt_msg}
         Dim groups() As DevExpress.XtraEditors.GroupControl = {NumberFormatGroup, OfflineWorkGroup, ScopeGroup, GroupInVisibleField, GeneralCompanyGroup, GeneralOperationGroup, GeneralRemindersGroup, InvoiceEntryGroup, InvoicePostingGroup, InvoicePrintGroup, InventoryCostGroup, InventoryItemsGroup, OrderWorkflowGroup, DimensionsCompanyGroup, DimensionsAccountsGroup, DevicesPrintersGroup, DevicesBarcodeGroup, CashierAgentGroup, HospitalInpatientGroup, HospitalPharmacyGroup, GroupControl1, GroupControl2, MaintenanceCommandsGroup, MaintenanceMessageGroup, PerformanceLogGroup}
         For Each control As DevExpress.XtraEditors.BaseEdit In editors
             CType(control.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -1319,51 +1319,51 @@ Partial Class FrmSetting
         VelratoBotTable.Dock = System.Windows.Forms.DockStyle.Top
         VelratoBotTable.Height = 172
         PlaceLabel(VelratoBotTable, LabelControl25, "LabelControl25", "مفتاح الذكاء الاصطناعي :", 0, 0)
-        ConfigureCenteredText(VelratoAiApiKey, "VelratoAiApiKey")
-        VelratoAiApiKey.Properties.UseSystemPasswordChar = True
-        VelratoAiApiKey.Properties.NullValuePrompt = "فارغ = خدمة سيلا السحابية (لا حاجة لمفتاح)"
-        VelratoAiApiKey.Properties.NullValuePromptShowForEmptyValue = True
-        VelratoAiApiKey.TabStop = False
-        PlaceEditor(VelratoBotTable, VelratoAiApiKey, 1, 0, 3)
-        PlaceLabel(VelratoBotTable, LabelVelratoAiProvider, "LabelVelratoAiProvider", "مزود الذكاء الاصطناعي :", 0, 1)
-        ConfigureCenteredText(VelratoAiProvider, "VelratoAiProvider")
-        VelratoAiProvider.Properties.Buttons.Clear()
-        VelratoAiProvider.Properties.Buttons.Add(New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Clear))
-        VelratoAiProvider.Properties.Items.AddRange(New Object() {"velrato", "claude"})
-        VelratoAiProvider.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
-        VelratoAiProvider.Properties.NullValuePrompt = "velrato (الافتراضي: خدمة سيلا السحابية)"
-        VelratoAiProvider.Properties.NullValuePromptShowForEmptyValue = True
-        VelratoAiProvider.TabStop = False
-        PlaceEditor(VelratoBotTable, VelratoAiProvider, 1, 1, 1)
-        PlaceLabel(VelratoBotTable, LabelVelratoAiModel, "LabelVelratoAiModel", "نموذج المساعد :", 2, 1)
-        ConfigureCenteredText(VelratoAiModel, "VelratoAiModel")
-        VelratoAiModel.Properties.NullValuePrompt = "تلقائي حسب السؤال (أو sonnet / opus)"
-        VelratoAiModel.Properties.NullValuePromptShowForEmptyValue = True
-        VelratoAiModel.TabStop = False
-        PlaceEditor(VelratoBotTable, VelratoAiModel, 3, 1, 1)
-        PlaceLabel(VelratoBotTable, LabelVelratoAiAgentMode, "LabelVelratoAiAgentMode", "وضع المساعد الذكي :", 0, 2)
-        ConfigureIndexCombo(VelratoAiAgentMode, "VelratoAiAgentMode", "البوت التقليدي كما هو", New Object() {"البوت التقليدي كما هو", "المساعد الذكي أولًا ثم التقليدي", "المساعد الذكي فقط"})
-        VelratoAiAgentMode.TabStop = False
-        PlaceEditor(VelratoBotTable, VelratoAiAgentMode, 1, 2, 3)
-        PlaceLabel(VelratoBotTable, LabelVelratoAiReadonlySqlMode, "LabelVelratoAiReadonlySqlMode", "استعلامات القراءة الحرة :", 0, 3)
-        ConfigureIndexCombo(VelratoAiReadonlySqlMode, "VelratoAiReadonlySqlMode", "المدير ومن تملك مجموعته الصلاحية", New Object() {"المدير ومن تملك مجموعته الصلاحية", "لمجموعة المدير فقط", "لمن تملك مجموعته الصلاحية"})
-        VelratoAiReadonlySqlMode.TabStop = False
-        PlaceEditor(VelratoBotTable, VelratoAiReadonlySqlMode, 1, 3, 3)
-        PlaceLabel(VelratoBotTable, LabelVelratoAiStatusCaption, "LabelVelratoAiStatusCaption", "حالة سيلا AI :", 0, 4)
-        LabelVelratoAiStatus.Name = "LabelVelratoAiStatus"
-        LabelVelratoAiStatus.AutoSizeMode = DevExpress.XtraEditors.LabelAutoSizeMode.None
-        LabelVelratoAiStatus.Appearance.Options.UseTextOptions = True
-        LabelVelratoAiStatus.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Near
-        LabelVelratoAiStatus.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
-        LabelVelratoAiStatus.Appearance.TextOptions.WordWrap = DevExpress.Utils.WordWrap.Wrap
-        LabelVelratoAiStatus.Height = 28
-        LabelVelratoAiStatus.Text = ""
-        PlaceEditor(VelratoBotTable, LabelVelratoAiStatus, 1, 4, 3)
+        ConfigureCenteredText(SilaAiApiKey, "VelratoAiApiKey")
+        SilaAiApiKey.Properties.UseSystemPasswordChar = True
+        SilaAiApiKey.Properties.NullValuePrompt = "فارغ = خدمة سيلا السحابية (لا حاجة لمفتاح)"
+        SilaAiApiKey.Properties.NullValuePromptShowForEmptyValue = True
+        SilaAiApiKey.TabStop = False
+        PlaceEditor(VelratoBotTable, SilaAiApiKey, 1, 0, 3)
+        PlaceLabel(VelratoBotTable, LabelSilaAiProvider, "LabelVelratoAiProvider", "مزود الذكاء الاصطناعي :", 0, 1)
+        ConfigureCenteredText(SilaAiProvider, "VelratoAiProvider")
+        SilaAiProvider.Properties.Buttons.Clear()
+        SilaAiProvider.Properties.Buttons.Add(New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Clear))
+        SilaAiProvider.Properties.Items.AddRange(New Object() {"velrato", "claude"})
+        SilaAiProvider.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
+        SilaAiProvider.Properties.NullValuePrompt = "velrato (الافتراضي: خدمة سيلا السحابية)"
+        SilaAiProvider.Properties.NullValuePromptShowForEmptyValue = True
+        SilaAiProvider.TabStop = False
+        PlaceEditor(VelratoBotTable, SilaAiProvider, 1, 1, 1)
+        PlaceLabel(VelratoBotTable, LabelSilaAiModel, "LabelVelratoAiModel", "نموذج المساعد :", 2, 1)
+        ConfigureCenteredText(SilaAiModel, "VelratoAiModel")
+        SilaAiModel.Properties.NullValuePrompt = "تلقائي حسب السؤال (أو sonnet / opus)"
+        SilaAiModel.Properties.NullValuePromptShowForEmptyValue = True
+        SilaAiModel.TabStop = False
+        PlaceEditor(VelratoBotTable, SilaAiModel, 3, 1, 1)
+        PlaceLabel(VelratoBotTable, LabelSilaAiAgentMode, "LabelVelratoAiAgentMode", "وضع المساعد الذكي :", 0, 2)
+        ConfigureIndexCombo(SilaAiAgentMode, "VelratoAiAgentMode", "البوت التقليدي كما هو", New Object() {"البوت التقليدي كما هو", "المساعد الذكي أولًا ثم التقليدي", "المساعد الذكي فقط"})
+        SilaAiAgentMode.TabStop = False
+        PlaceEditor(VelratoBotTable, SilaAiAgentMode, 1, 2, 3)
+        PlaceLabel(VelratoBotTable, LabelSilaAiReadonlySqlMode, "LabelVelratoAiReadonlySqlMode", "استعلامات القراءة الحرة :", 0, 3)
+        ConfigureIndexCombo(SilaAiReadonlySqlMode, "VelratoAiReadonlySqlMode", "المدير ومن تملك مجموعته الصلاحية", New Object() {"المدير ومن تملك مجموعته الصلاحية", "لمجموعة المدير فقط", "لمن تملك مجموعته الصلاحية"})
+        SilaAiReadonlySqlMode.TabStop = False
+        PlaceEditor(VelratoBotTable, SilaAiReadonlySqlMode, 1, 3, 3)
+        PlaceLabel(VelratoBotTable, LabelSilaAiStatusCaption, "LabelVelratoAiStatusCaption", "حالة سيلا AI :", 0, 4)
+        LabelSilaAiStatus.Name = "LabelVelratoAiStatus"
+        LabelSilaAiStatus.AutoSizeMode = DevExpress.XtraEditors.LabelAutoSizeMode.None
+        LabelSilaAiStatus.Appearance.Options.UseTextOptions = True
+        LabelSilaAiStatus.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Near
+        LabelSilaAiStatus.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        LabelSilaAiStatus.Appearance.TextOptions.WordWrap = DevExpress.Utils.WordWrap.Wrap
+        LabelSilaAiStatus.Height = 28
+        LabelSilaAiStatus.Text = ""
+        PlaceEditor(VelratoBotTable, LabelSilaAiStatus, 1, 4, 3)
         'صف وضع المساعد الذكي مخفي: ارتفاعه صفر وخاناته غير مرئية.
         For Each hiddenRow As Integer In {2}
             VelratoBotTable.RowStyles(hiddenRow).Height = 0
         Next
-        For Each hiddenControl As System.Windows.Forms.Control In New System.Windows.Forms.Control() {LabelVelratoAiAgentMode, VelratoAiAgentMode}
+        For Each hiddenControl As System.Windows.Forms.Control In New System.Windows.Forms.Control() {LabelSilaAiAgentMode, SilaAiAgentMode}
             hiddenControl.Visible = False
         Next
         VelratoBotTable.Height = 140
