@@ -854,7 +854,7 @@ END", conn, tx)
                     gridView.RestoreLayoutFromXml(tempPath)
                 End Using
                 ' Runs after the NativeLayoutRestore scope has been disposed.
-                VelratoGridColumnMinWidthHelper.ApplyToView(view)
+                SilaGridColumnMinWidthHelper.ApplyToView(view)
                 RaiseEvent LayoutRestored(view)
                 Return
             End If
@@ -862,7 +862,7 @@ END", conn, tx)
             Dim treeList = TryCast(view, TreeList)
             If treeList IsNot Nothing Then
                 treeList.RestoreLayoutFromXml(tempPath)
-                VelratoGridColumnMinWidthHelper.ApplyToView(view)
+                SilaGridColumnMinWidthHelper.ApplyToView(view)
                 RaiseEvent LayoutRestored(view)
             End If
         Finally
