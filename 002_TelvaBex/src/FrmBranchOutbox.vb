@@ -380,7 +380,7 @@ Public Class FrmBranchOutbox
                           "بقي " & counts.Unsettled.ToString("N0", Globalization.CultureInfo.CurrentCulture) &
                           " من عمل الفرع لم يصل إلى الشركة بعد.",
                           "كل شيء وصل إلى الشركة؛ يمكن تحديث الفرع من الشركة.")
-        Dim migration = SilaBranchMigration.CurrentLine
+        Dim migration = VelratoBranchMigration.CurrentLine
         ' An action line carried from a command wins over the headline. The migration line is
         ' appended only when non-empty.
         StatusLine.Text = If(_actionLine,

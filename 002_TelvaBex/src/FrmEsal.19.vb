@@ -215,7 +215,7 @@ Partial Public Class FrmEsal
         If Not DocumentDate.EditValue Is Nothing AndAlso Not IsDBNull(DocumentDate.EditValue) AndAlso IsDate(DocumentDate.EditValue) Then defaultDate = CDate(DocumentDate.EditValue).Date
 
         ' For a Long, "<> Nothing" means "<> 0", so a sheet currency of 0 falls back to SysCurrID.
-        Dim settings = New SilaReceiptImportSettings() With {
+        Dim settings = New VelratoReceiptImportSettings() With {
             .FormType = formNo,
             .SheetID = OBJ.ToDec(DocumentType_Sheet),
             .SheetName = Convert.ToString(SelectedSheetName),
@@ -243,7 +243,7 @@ Partial Public Class FrmEsal
             .AccountTypeRoots = FrmQaidMaly.SmartImportAccountTypeRoots(),
             .TreeNumberingMode = OBJ.ToDec(ProgDr("TreeType")),
             .SysCurrID = OBJ.ToDec(SysCurrID)}
-        Dim profile = New SilaReceiptsImportProfile(settings)
+        Dim profile = New VelratoReceiptsImportProfile(settings)
         dialog.ConfigureDocumentImport(profile, hostContext,
                                        Sub() ReceiptSmartCreateProductLookup(Me, profile))
         Return True
@@ -298,7 +298,7 @@ Partial Public Class FrmEsal
         If path Is Nothing Then Exit Sub
         Try
             ' The path returned by ExportReceipt is the one logged and shown to the user.
-            path = SilaDocumentExchange.ExportReceipt(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(EsalID.Text)), CLng(OBJ.ToDec(DocumentType_Sheet)), path)
+            path = VelratoDocumentExchange.ExportReceipt(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(EsalID.Text)), CLng(OBJ.ToDec(DocumentType_Sheet)), path)
             SetUserHistory(0, 0, "تصدير إلى سيلا", "تصدير [ إيصال " & If(DocumentNo.Text.Trim() <> "", DocumentNo.Text.Trim(), EsalID.Text.Trim()) & " ] إلى ملف إكسل عند الساعة: " & Now)
             ReportSilaExport(path, TryCast(sender, IWin32Window))
         Catch ex As InvalidOperationException

@@ -230,7 +230,7 @@ Partial Public Class FrmFatora
                 ' default-unit price. 3 is cost, 2 and 1 are the ItemSarJJ and ItemSarJ lists, and
                 ' anything else is the default-unit price.
                 If FatoraSarType.SelectedIndex = 4 Then
-                    Dim ItemLastSalePrice = SilaFatoraLastSalePrice.TryGetLastSaleUnitPrice(OBJ.SQLconn.ConnectionString, OBJ.ToDec(ItemDr("ItemID")), OBJ.ToDec(TreeID.Text), OBJ.ToDec(CurrID.Text), 0, 0)
+                    Dim ItemLastSalePrice = VelratoFatoraLastSalePrice.TryGetLastSaleUnitPrice(OBJ.SQLconn.ConnectionString, OBJ.ToDec(ItemDr("ItemID")), OBJ.ToDec(TreeID.Text), OBJ.ToDec(CurrID.Text), 0, 0)
                     If ItemLastSalePrice.HasValue Then
                         ' The last sale price is taken per base unit and multiplied by this line's
                         ' unit factor.

@@ -90,7 +90,7 @@ Partial Public Class FrmFatora
                                 deleteValuationNote = ConfirmManufacturingValuationPreview(False, False)
                                 If String.IsNullOrWhiteSpace(deleteValuationNote) Then Return
                             End If
-                            SilaInvoiceDocumentLifecycleService.Delete(
+                            VelratoInvoiceDocumentLifecycleService.Delete(
                                 OBJ.SQLconn.ConnectionString,
                                 CType(OBJ.ToDec(FatoraID.Text), Long),
                                 DocumentType_Sheet,

@@ -294,8 +294,8 @@ Partial Public Class FrmFatora
                 End If
             End Sub,
             FatoraID, DocumentWait, DonDocumentLable)
-        VelratoDocumentActionVisuals.ApplyIcon(BtnFatoraDon, True, 22)
-        VelratoDocumentActionVisuals.ApplyIcon(BtnDocumentWait, False, 22)
+        SilaDocumentActionVisuals.ApplyIcon(BtnFatoraDon, True, 22)
+        SilaDocumentActionVisuals.ApplyIcon(BtnDocumentWait, False, 22)
         VelratoDocumentEditState.Attach(
             Me,
             Function() OBJ.ToDec(FatoraID.Text) > 0 AndAlso (OBJ.ToDec(DocumentWait.Text) <> 1 OrElse DonDocumentLable.Visible),

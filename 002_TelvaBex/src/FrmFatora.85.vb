@@ -30,9 +30,9 @@ Partial Public Class FrmFatora
             Return False
         End If
 
-        Dim printData As SilaManufacturingPrintData
+        Dim printData As VelratoManufacturingPrintData
         Try
-            printData = Await SilaManufacturingPrintData.LoadAsync(receiptId, documentType, readContext.Journal.ConnectionString)
+            printData = Await VelratoManufacturingPrintData.LoadAsync(receiptId, documentType, readContext.Journal.ConnectionString)
 
         Catch ex As Exception
             ' A load failure shows the innermost exception message and aborts the print.
@@ -94,9 +94,9 @@ Partial Public Class FrmFatora
             End Select
         End If
 
-        Dim productsMaterialsTotal = SilaManufacturingPrintData.SumColumn(printData.Products, "MaterialCost")
-        Dim productsExpensesTotal = SilaManufacturingPrintData.SumColumn(printData.Products, "ExpenseAllocated")
-        Dim productsGrandTotal = SilaManufacturingPrintData.SumColumn(printData.Products, "TotalCost")
+        Dim productsMaterialsTotal = VelratoManufacturingPrintData.SumColumn(printData.Products, "MaterialCost")
+        Dim productsExpensesTotal = VelratoManufacturingPrintData.SumColumn(printData.Products, "ExpenseAllocated")
+        Dim productsGrandTotal = VelratoManufacturingPrintData.SumColumn(printData.Products, "TotalCost")
         Dim currencyLabel = Convert.ToString(dr("CurrName"))
         Dim grossTotal = Convert.ToDecimal(dr("CurrFatoraTotal"))
         Dim discountTotal = Convert.ToDecimal(dr("CurrFatoraAlkhasm"))
@@ -108,7 +108,7 @@ Partial Public Class FrmFatora
         Report.Parameters.Item("ProductsMaterialsTotal").Value = productsMaterialsTotal.ToString("n3")
         Report.Parameters.Item("ProductsExpensesTotal").Value = productsExpensesTotal.ToString("n3")
         Report.Parameters.Item("ProductsGrandTotal").Value = productsGrandTotal.ToString("n3")
-        Report.Parameters.Item("ExpensesTotal").Value = SilaManufacturingPrintData.SumColumn(printData.Expenses, "Amount").ToString("n3")
+        Report.Parameters.Item("ExpensesTotal").Value = VelratoManufacturingPrintData.SumColumn(printData.Expenses, "Amount").ToString("n3")
 
         Report.Parameters.Item("RawNet").Value = netPayable.ToString("n3") & " " & currencyLabel
         Report.Parameters.Item("RawDiscountNote").Value = If(discountTotal <> 0,
@@ -133,7 +133,7 @@ Partial Public Class FrmFatora
             printNumberFormat, VelratoNumberKind.Amount, productsExpensesTotal, Report.Parameters.Item("ProductsExpensesTotal").Value)
         Report.Parameters.Item("ProductsGrandTotal").Value = VelratoNumberOutputOnly.Text(
             printNumberFormat, VelratoNumberKind.Amount, productsGrandTotal, Report.Parameters.Item("ProductsGrandTotal").Value)
-        Dim expensesTotal = SilaManufacturingPrintData.SumColumn(printData.Expenses, "Amount")
+        Dim expensesTotal = VelratoManufacturingPrintData.SumColumn(printData.Expenses, "Amount")
         Report.Parameters.Item("ExpensesTotal").Value = VelratoNumberOutputOnly.Text(
             printNumberFormat, VelratoNumberKind.Amount, expensesTotal, Report.Parameters.Item("ExpensesTotal").Value)
         ' Net, discount note and amount in words are rebuilt only when an amount format override

@@ -326,7 +326,7 @@ Partial Public Class FrmGarmetraAmal
                     SilaDocumentStateMark.ApplyToReport(rpt, Me)
                     ' A balance that was dropped for an account mismatch, or that is no longer
                     ' current, is hidden rather than printed.
-                    If printBalance Is Nothing OrElse Not SilaScopedAccountBalance.IsCurrent(printBalance) Then SilaCustomerPrintFields.HideUnavailableBalance(rpt)
+                    If printBalance Is Nothing OrElse Not SilaScopedAccountBalance.IsCurrent(printBalance) Then VelratoCustomerPrintFields.HideUnavailableBalance(rpt)
 
                     ' The document is built before it goes to the viewer, so the preview shows the
                     ' final parameters.
@@ -433,7 +433,7 @@ Partial Public Class FrmGarmetraAmal
                     End If
                     VelratoNumberOutputOnly.Prepare(rpt, printNumberSnapshot, printValues, Nothing)
                     SilaDocumentStateMark.ApplyToReport(rpt, Me)
-                    If printBalance Is Nothing OrElse Not SilaScopedAccountBalance.IsCurrent(printBalance) Then SilaCustomerPrintFields.HideUnavailableBalance(rpt)
+                    If printBalance Is Nothing OrElse Not SilaScopedAccountBalance.IsCurrent(printBalance) Then VelratoCustomerPrintFields.HideUnavailableBalance(rpt)
 
                     rpt.CreateDocument()
                     FrmReport.docViewer.DocumentSource = rpt

@@ -91,12 +91,12 @@ Partial Public Class FrmGarmetraAmal
         VelratoPermissionEvaluator.RevalidateLive()
         ' The branch condition is appended to the read, so an order outside the current branch
         ' scope returns no row and fails the single-row check.
-        Using rows As System.Data.DataTable = VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection(VelratoWorkOrderEditRecordContext.BuildReadQuery(orderID) & VelratoBranchScope.DocumentCondition("a.BranchID"), 30, source, Nothing)
+        Using rows As System.Data.DataTable = VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection(SilaWorkOrderEditRecordContext.BuildReadQuery(orderID) & VelratoBranchScope.DocumentCondition("a.BranchID"), 30, source, Nothing)
             ' Exactly one row is required, and its TreeID must still equal the account the print
             ' was prepared for.
             If rows Is Nothing OrElse rows.Rows.Count <> 1 OrElse CLng(OBJ.ToDec(rows.Rows(0)("TreeID"), Nothing)) <> tree Then Return False
             Dim context As VelratoPermissionContext = Nothing
-            If Not VelratoWorkOrderEditRecordContext.TryCreate(rows.Rows(0), orderID, context) Then Return False
+            If Not SilaWorkOrderEditRecordContext.TryCreate(rows.Rows(0), orderID, context) Then Return False
             Return VelratoPermissionEvaluator.Evaluate("workorders.order.print", context, False).ExecuteAllowed AndAlso IsWorkOrderEditFrameCurrent(orderID, source, actor, scopeIdentity) AndAlso inputStamp = WorkOrderPrintInputStamp()
         End Using
     End Function

@@ -54,7 +54,7 @@ Partial Public Class FrmTreeMelsavel
 
             ' When ToDate is empty, the as-of date falls back to today. Math.Max turns a missing
             ' selection (-1) into 0.
-            Dim selection = New VelratoAccountBalanceReportSelection(OBJ.ToDec(TreeID.Text), OBJ.ToDec(TreeParentLevel.Text), OBJ.ToDec(TreeLevel.Text), CLng(OBJ.ToDec(SelectedTreeID)) <> 0, UserDr Is Nothing OrElse OBJ.ToDec(UserDr("ShowHideTree")) <> 0, TreeGroup.Text.Trim, currencyText, aging, If(Not ToDate.EditValue Is Nothing, CDate(ToDate.DateTime).Date, Date.Today), Date.Today, Math.Max(0, HesabType.SelectedIndex), ShowZeroMelsavel.Checked)
+            Dim selection = New SilaAccountBalanceReportSelection(OBJ.ToDec(TreeID.Text), OBJ.ToDec(TreeParentLevel.Text), OBJ.ToDec(TreeLevel.Text), CLng(OBJ.ToDec(SelectedTreeID)) <> 0, UserDr Is Nothing OrElse OBJ.ToDec(UserDr("ShowHideTree")) <> 0, TreeGroup.Text.Trim, currencyText, aging, If(Not ToDate.EditValue Is Nothing, CDate(ToDate.DateTime).Date, Date.Today), Date.Today, Math.Max(0, HesabType.SelectedIndex), ShowZeroMelsavel.Checked)
             Dim costFilter As Long? = Nothing
             Dim projectFilter As Long? = Nothing
             If OBJ.ToDec(TreeCostID.Text) > 0 Then costFilter = OBJ.ToDec(TreeCostID.Text)

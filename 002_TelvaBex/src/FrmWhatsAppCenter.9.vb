@@ -92,7 +92,7 @@ Partial Public Class FrmWhatsAppCenter
             ' If the resolved id differs from the approved preview's id, nothing is enqueued.
             ' FocusBulkValidation then sends the operator back to the preview button.
             If commandId <> options.BatchId Then Throw New InvalidOperationException("WA_BATCH_COMMAND_MISMATCH")
-            Dim recipients = selectedRows.Select(Function(row) New VelratoWhatsAppBatchRecipient(row.RecipientE164)).ToList()
+            Dim recipients = selectedRows.Select(Function(row) New SilaWhatsAppBatchRecipient(row.RecipientE164)).ToList()
 
             Dim batchId = _runtime.CreateBatch(
                 options,

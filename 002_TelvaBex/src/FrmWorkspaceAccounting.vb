@@ -270,7 +270,7 @@ Public Class FrmWorkspaceAccounting
         If ModuleDefinition Is Nothing AndAlso mainForm IsNot Nothing Then
             ModuleDefinition = mainForm.GetWorkspaceCatalogModule("Accounting")
         End If
-        _dashboardProvider = New VelratoJournalsWorkspaceDashboardProvider()
+        _dashboardProvider = New SilaJournalsWorkspaceDashboardProvider()
         ApplyWorkspaceAuthorization()
         ConfigureSourceCommands()
         BuildAdditionalCommands()
@@ -978,7 +978,7 @@ Public Class FrmWorkspaceAccounting
         Try
             dashboard.ClearError()
             Dim snapshot As VelratoWorkspaceDashboardSnapshot
-            snapshot = Await VelratoWorkspaceAnalyticsExecutionGate.RunAsync(SchedulerModuleKey, Function(gateToken) _dashboardProvider.LoadAnalyticsAsync(context, gateToken), token, SilaWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "analytics", context), False, "analytics")
+            snapshot = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(SchedulerModuleKey, Function(gateToken) _dashboardProvider.LoadAnalyticsAsync(context, gateToken), token, SilaWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "analytics", context), False, "analytics")
             ' A result is dropped if it was cancelled or superseded, if the form is going away, or
             ' if the user changed the date range while it loaded.
             If token.IsCancellationRequested OrElse version <> _analyticsVersion OrElse IsDisposed OrElse Disposing OrElse Not MatchesCurrentDateSelection(context) Then Return Nothing
@@ -1022,7 +1022,7 @@ Public Class FrmWorkspaceAccounting
         Try
             dashboard.ClearError()
             Dim page As VelratoWorkspaceMovementPage
-            page = Await VelratoWorkspaceAnalyticsExecutionGate.RunAsync(SchedulerModuleKey, Function(gateToken) _dashboardProvider.LoadMovementPageAsync(context, gateToken), token, SilaWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "movement", context), False, "movement")
+            page = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(SchedulerModuleKey, Function(gateToken) _dashboardProvider.LoadMovementPageAsync(context, gateToken), token, SilaWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "movement", context), False, "movement")
             If token.IsCancellationRequested OrElse version <> _movementVersion OrElse IsDisposed OrElse Disposing OrElse Not MatchesCurrentDateSelection(context) Then Return Nothing
             Return page
         Catch ex As OperationCanceledException
@@ -1078,7 +1078,7 @@ Public Class FrmWorkspaceAccounting
         ' The label is built before the await, so the callback shows the caption as it was when
         ' the load started.
         Dim periodLabel = _journalDocumentCaption & " — هذا الأسبوع"
-        Await MyWorkLoads.LoadAsync(_lifetimeCancellation.Token, Function(token) VelratoWorkspaceMyWorkDataService.LoadJournalMyWorkAsync(loadJournals, loadAmounts, token, kpiContext), Function(result) periodLabel)
+        Await MyWorkLoads.LoadAsync(_lifetimeCancellation.Token, Function(token) SilaWorkspaceMyWorkDataService.LoadJournalMyWorkAsync(loadJournals, loadAmounts, token, kpiContext), Function(result) periodLabel)
     End Sub
 
 End Class

@@ -68,7 +68,7 @@ Partial Public Class FrmWorkspaceModuleHub
         Me.Text = Me.ModuleDefinition.Caption
         Me.workspaceRibbonSurface.BindModule(Me.ModuleDefinition)
         Me.RefreshMyWorkCommands()
-        _dashboardProvider = VelratoWorkspaceModuleDashboardProviderFactory.Create(Me.ModuleDefinition)
+        _dashboardProvider = SilaWorkspaceModuleDashboardProviderFactory.Create(Me.ModuleDefinition)
         _pagedDashboardProvider = TryCast(_dashboardProvider, ISilaWorkspacePagedModuleDashboardProvider)
         Me.ApplyWorkspaceAuthorization()
         Me.moduleDashboard.SelectView(Me.ModuleDefinition)
@@ -204,7 +204,7 @@ Partial Public Class FrmWorkspaceModuleHub
         Me.UpdateDashboardLoadingState()
 
         Try
-            Dim snapshot As SilaWorkspaceModuleDashboardSnapshot = Await VelratoWorkspaceAnalyticsExecutionGate.RunAsync(Of SilaWorkspaceModuleDashboardSnapshot)(
+            Dim snapshot As SilaWorkspaceModuleDashboardSnapshot = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(Of SilaWorkspaceModuleDashboardSnapshot)(
                 Me.SchedulerModuleKey,
                 Function(gateToken As System.Threading.CancellationToken) Me._dashboardProvider.LoadAsync(context, gateToken),
                 token,
@@ -266,7 +266,7 @@ Partial Public Class FrmWorkspaceModuleHub
         Me.UpdateDashboardLoadingState()
 
         Try
-            Dim page As VelratoWorkspaceMovementPage = Await VelratoWorkspaceAnalyticsExecutionGate.RunAsync(Of VelratoWorkspaceMovementPage)(
+            Dim page As VelratoWorkspaceMovementPage = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(Of VelratoWorkspaceMovementPage)(
                 Me.SchedulerModuleKey,
                 Function(gateToken As System.Threading.CancellationToken) Me._pagedDashboardProvider.LoadMovementPageAsync(context, gateToken),
                 token,
@@ -509,7 +509,7 @@ Partial Public Class FrmWorkspaceModuleHub
         ' If automatic loading is turned off, or the coordinator is not healthy, nothing is
         ' scheduled. The dashboard shows an on-demand prompt instead, and data loads only when the
         ' user presses refresh.
-        If Not VelratoWorkspacePerformanceOptions.AutoLoadAnalytics OrElse VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceIdleAutoLoadHealthState.Healthy Then
+        If Not VelratoWorkspacePerformanceOptions.AutoLoadAnalytics OrElse VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceAutoLoadHealthState.Healthy Then
             Me.moduleDashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
             Return
         End If
@@ -645,7 +645,7 @@ Partial Public Class FrmWorkspaceModuleHub
     Private Sub CancelDashboardLoad()
         Threading.Interlocked.Increment(Me._refreshVersion)
         Me._autoReveal.Abandon()
-        If VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceIdleAutoLoadHealthState.Healthy Then
+        If VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceAutoLoadHealthState.Healthy Then
             Me.moduleDashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
         End If
         CancelAndDispose(Me._summaryCancellation)

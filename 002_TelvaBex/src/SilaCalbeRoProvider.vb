@@ -576,7 +576,7 @@ Public NotInheritable Class SilaCalbeRoProvider
         ' Send operations are handed entirely to FromException. They skip the runtime mapping and
         ' retry classification below.
         If fallbackCode.StartsWith("WA_SEND_", StringComparison.Ordinal) Then
-            Return SilaWhatsAppFailureDiagnostics.FromException(ex, fallbackCode, fallbackMessage)
+            Return VelratoWhatsAppFailureDiagnostics.FromException(ex, fallbackCode, fallbackMessage)
         End If
         Dim diagnosticCode = fallbackCode
         Dim userMessage = fallbackMessage
@@ -602,7 +602,7 @@ Public NotInheritable Class SilaCalbeRoProvider
         ' A retry-after hint is computed only while the code is still the fallback. More specific
         ' codes, whether mapped above or taken from the message, carry no retry hint.
         If String.Equals(diagnosticCode, fallbackCode, StringComparison.Ordinal) Then
-            retryAfterSeconds = SilaWhatsAppFailureDiagnostics.ClassifySessionFailure(
+            retryAfterSeconds = VelratoWhatsAppFailureDiagnostics.ClassifySessionFailure(
                 ex, diagnosticCode, userMessage)
         End If
         Return New VelratoWhatsAppProviderException(diagnosticCode, userMessage, retryAfterSeconds,

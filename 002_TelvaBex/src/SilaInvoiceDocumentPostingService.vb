@@ -227,7 +227,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
                         End If
                         ' The unknown-outcome exceptions carry the request and operation revision
                         ' so the caller can recover the result.
-                        If effectiveCommitUnknown Then Throw New SilaManufacturingEffectiveCommitUnknownException(request, operationRevision, ex)
+                        If effectiveCommitUnknown Then Throw New VelratoManufacturingEffectiveCommitUnknownException(request, operationRevision, ex)
                         If reviewCommitUnknown Then Throw New SilaManufacturingReviewCommitUnknownException(ex)
                         Throw
                     Finally

@@ -56,7 +56,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         If isThickness Then
             Return If(value >= 1D, value, value * 100D)
         End If
-        Return SilaSlabAreaLogic.ToMeters(value) * 100D
+        Return VelratoSlabAreaLogic.ToMeters(value) * 100D
     End Function
 
     ''' <summary>

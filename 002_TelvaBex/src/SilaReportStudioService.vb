@@ -139,8 +139,8 @@ Friend NotInheritable Class SilaReportStudioService
         Demand(context)
         Dim datasets As New JArray()
         Using EnterActor(context)
-            For Each provider In SilaReportDatasetRegistry.Catalog(context)
-                Dim entry = SilaReportDatasetRegistry.Find(provider.DatasetId)
+            For Each provider In VelratoReportDatasetRegistry.Catalog(context)
+                Dim entry = VelratoReportDatasetRegistry.Find(provider.DatasetId)
                 If entry IsNot Nothing AndAlso context.ReportAllowed(entry.ReportFlag) Then
                     datasets.Add(New JObject(
                         New JProperty("dataset_id", provider.DatasetId),
@@ -165,7 +165,7 @@ Friend NotInheritable Class SilaReportStudioService
         capabilities("design") = True
         capabilities("share") = SilaReportStudioRepository.IsAdministrator(context)
         capabilities("templates") = SilaReportStudioRepository.IsAdministrator(context)
-        Dim freeQuery = SilaReportStudioFreeQuery.Available(context)
+        Dim freeQuery = VelratoReportStudioFreeQuery.Available(context)
         Dim templates As JArray
         Try
             templates = VelratoReportStudioTemplates.Catalog(context)
@@ -181,7 +181,7 @@ Friend NotInheritable Class SilaReportStudioService
             New JProperty("free_query", New JObject(
                 New JProperty("available", freeQuery),
                 New JProperty("note", If(freeQuery, "الاستعلام الحر متاح لمدير النظام الأصلي على هذا الجهاز حين يعجز كل مصدر وتقرير أصلي؛ نتيجته ليست تقرير سيلا رسميًا.", "الاستعلام الحر متاح لمدير النظام الأصلي على جهاز سيلا فقط.")))),
-            New JProperty("reports", SilaReportStudioCatalog.Entries(context)),
+            New JProperty("reports", VelratoReportStudioCatalog.Entries(context)),
             New JProperty("templates", templates),
             New JProperty("sharing", If(SilaReportStudioRepository.IsAdministrator(context),
                                        SilaReportStudioRepository.Execute(context, "sharing", New JObject(), Nothing),
@@ -231,9 +231,9 @@ Friend NotInheritable Class SilaReportStudioService
         ' Each source kind returns early here. Anything other than catalog, analysis or query
         ' is looked up as a registered dataset.
         If parsed.Definition.SourceKind = "catalog" Then
-            Dim catalogEntry = SilaReportStudioCatalog.Entry(context, parsed.Definition.SourceKey)
+            Dim catalogEntry = VelratoReportStudioCatalog.Entry(context, parsed.Definition.SourceKey)
             Dim catalogErrors As New List(Of String)()
-            If Not SilaReportStudio.Validate(parsed.Definition, SilaReportStudioCatalog.Metadata(catalogEntry), catalogErrors) Then
+            If Not SilaReportStudio.Validate(parsed.Definition, VelratoReportStudioCatalog.Metadata(catalogEntry), catalogErrors) Then
                 Throw New ArgumentException(String.Join(" | ", catalogErrors))
             End If
             Return parsed.Definition
@@ -244,10 +244,10 @@ Friend NotInheritable Class SilaReportStudioService
         End If
         If parsed.Definition.SourceKind = "query" Then
             ' الاستعلام الحر حصرًا لمن أُتيح له، ونتيجته لا تُعتمد كتقرير سيلا رسمي.
-            If Not SilaReportStudioFreeQuery.Available(context) Then Throw New UnauthorizedAccessException("الاستعلام الحر متاح لمدير النظام الأصلي فقط على جهاز سيلا.")
+            If Not VelratoReportStudioFreeQuery.Available(context) Then Throw New UnauthorizedAccessException("الاستعلام الحر متاح لمدير النظام الأصلي فقط على جهاز سيلا.")
             Return parsed.Definition
         End If
-        Dim provider = SilaReportDatasetRegistry.Find(parsed.Definition.SourceKey)
+        Dim provider = VelratoReportDatasetRegistry.Find(parsed.Definition.SourceKey)
         If provider Is Nothing OrElse Not context.ReportAllowed(provider.ReportFlag) Then Throw New UnauthorizedAccessException("المصدر غير متاح بصلاحياتك الحالية.")
         ' Year checks run before the provider is described, so a web or single-year request
         ' fails early.
@@ -486,7 +486,7 @@ Friend NotInheritable Class SilaReportStudioService
                 New JProperty("cache_control", New JObject(New JProperty("type", "ephemeral")))))
         Dim cleanHistory = NormalizeHistory(history)
         Dim envelope As New JObject(
-            New JProperty("current_definition", SilaReportStudioEntityResolution.MaskCurrent(current)),
+            New JProperty("current_definition", VelratoReportStudioEntityResolution.MaskCurrent(current)),
             New JProperty("request", prompt))
         ' History is added only when something survives normalisation.
         If cleanHistory.Count > 0 Then envelope("history") = cleanHistory
@@ -601,7 +601,7 @@ Friend NotInheritable Class SilaReportStudioService
                         Try
                             ' حل أسماء الكيانات قد يُرجع عرض اختيار للمستخدم؛
                             ' وإلا يُتحقق من التعريف كالمعتاد.
-                            Dim resolved = SilaReportStudioEntityResolution.Resolve(context, prompt, current, candidate)
+                            Dim resolved = VelratoReportStudioEntityResolution.Resolve(context, prompt, current, candidate)
                             ' A non-null result from entity resolution is returned as is,
                             ' without Validate.
                             If resolved IsNot Nothing Then Return resolved

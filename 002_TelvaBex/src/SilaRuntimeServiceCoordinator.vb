@@ -111,7 +111,7 @@ Public NotInheritable Class SilaRuntimeServiceCoordinator
             End If
             _userScopeKey = information.CacheKey
         End SyncLock
-        SilaWorkspaceIdleAutoLoadCoordinator.ResetSession()
+        VelratoWorkspaceIdleAutoLoadCoordinator.ResetSession()
         mainForm.SetRuntimeUserServicesEnabled(True)
         mainForm.RunDeferredUserStartupServices()
         TelvaBexModule.OBJ.ResetAmbientConnection()
@@ -122,7 +122,7 @@ Public NotInheritable Class SilaRuntimeServiceCoordinator
         SilaPermissionEvaluator.Invalidate()
         SilaPermissionEvaluator.ForgetLastKnownGood()
         TelvaBexModule.OBJ.ResetAmbientConnection()
-        SilaWorkspaceIdleAutoLoadCoordinator.CancelAll()
+        VelratoWorkspaceIdleAutoLoadCoordinator.CancelAll()
         SyncLock SyncRoot
             _userScopeKey = String.Empty
         End SyncLock
@@ -137,7 +137,7 @@ Public NotInheritable Class SilaRuntimeServiceCoordinator
         SilaPermissionEvaluator.Invalidate()
         SilaPermissionEvaluator.ForgetLastKnownGood()
         SilaPermissionV2SchemaService.ResetConnectionCache()
-        SilaWorkspaceIdleAutoLoadCoordinator.CancelAll()
+        VelratoWorkspaceIdleAutoLoadCoordinator.CancelAll()
         SyncLock SyncRoot
             ' Clearing both keys makes the next StartCompanyScope for the same company run in
             ' full.

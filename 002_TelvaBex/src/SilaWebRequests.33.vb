@@ -30,7 +30,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If priceByLine.ContainsKey(lineID) Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", at & ".line_id")
             priceByLine(lineID) = price
         Next
-        Dim result As VelratoOrderPricingResult = SilaOrderPricingService.PriceOrder(
+        Dim result As VelratoOrderPricingResult = VelratoOrderPricingService.PriceOrder(
           c, tx, target.SheetID, target.DocumentID, priceByLine, user.UserNo,
           Function(key) user.Can(key))
         ' A permission shortfall is checked before Done, so it surfaces as permission denied
@@ -288,7 +288,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' links. A refused resync aborts the approve.
         Dim resync As SilaDocumentLinkResult = VelratoOrderDocumentFactory.ResyncTargetLinks(c, tx, doc.Value.DocType, doc.Value.FatoraID, user.UserNo, overdeliverInvoice)
         If resync.Outcome = SilaDocumentLinkOutcome.Refused Then Throw New SilaWebRejection("WEB_ORDER_LINK_REFUSED", "lines", New InvalidOperationException(resync.Message))
-        Dim evaluation As SilaPurchaseMatchResult = VelratoPurchaseMatchService.Evaluate(c, tx, doc.Value.DocType, doc.Value.FatoraID, Nothing)
+        Dim evaluation As VelratoPurchaseMatchResult = VelratoPurchaseMatchService.Evaluate(c, tx, doc.Value.DocType, doc.Value.FatoraID, Nothing)
         Dim canAccept As Boolean = overdeliverInvoice(SilaOrderWorkflowHost.PermissionKey(2, "varianceaccept"))
         Select Case VelratoPurchaseMatchService.Decide(evaluation, reason, canAccept)
             Case VelratoPurchaseVarianceDecision.ReasonRequired
@@ -331,7 +331,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' are resynced, evaluated and cleared of awaiting.
         Dim resolvedEntry As Boolean = kind = "invoice.approve" OrElse (kind = "invoice.update" AndAlso result.Posted)
         Dim sheetIsPurchase As Boolean = VelratoOrderWorkflowSettings.ReadBook(c, tx, result.SheetID).BookType = 2
-        Dim evaluation As SilaPurchaseMatchResult = Nothing
+        Dim evaluation As VelratoPurchaseMatchResult = Nothing
         If resolvedEntry _
           Then
             Dim resync As SilaDocumentLinkResult = VelratoOrderDocumentFactory.ResyncTargetLinks(c, tx, result.SheetID, result.DocumentID, user.UserNo, overdeliverInvoice)
@@ -357,7 +357,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Dim reason As String = If(body Is Nothing OrElse kind <> "invoice.approve", String.Empty, VelratoPurchaseMatchService.CleanReason(Text(body, "variance_reason", 300, "variance_reason")))
             If kind = "invoice.approve" AndAlso evaluation.NeedsAcceptance AndAlso reason = String.Empty _
                 Then Throw New SilaWebRejection("WEB_PURCHASE_VARIANCE_REASON_REQUIRED", "variance_reason")
-            Dim accepted As SilaPurchaseMatchResult = VelratoPurchaseMatchService.RecordAccepted(c, tx, result.SheetID, result.DocumentID, evaluation.Variances, user.UserNo, overdeliverInvoice, If(reason = String.Empty, Nothing, reason & " (سيلا ويب)"))
+            Dim accepted As VelratoPurchaseMatchResult = VelratoPurchaseMatchService.RecordAccepted(c, tx, result.SheetID, result.DocumentID, evaluation.Variances, user.UserNo, overdeliverInvoice, If(reason = String.Empty, Nothing, reason & " (سيلا ويب)"))
             If accepted.Outcome = VelratoPurchaseMatchOutcome.PermissionDenied Then
                 Throw New SilaWebRejection("WEB_PURCHASE_VARIANCE", "lines")
             End If

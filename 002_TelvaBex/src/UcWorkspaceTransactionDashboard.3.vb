@@ -384,7 +384,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
             SilaWorkspaceChartBinder.Clear(chartTrend)
         End If
         Dim trendSeries As DevExpress.XtraCharts.Series = Nothing
-        If trendReady Then trendSeries = SilaWorkspaceChartPresentation.SelectSeries(chartTrend, trendBinding)
+        If trendReady Then trendSeries = VelratoWorkspaceChartPresentation.SelectSeries(chartTrend, trendBinding)
         If trendSeries IsNot Nothing Then
             If trendReady Then
                 trendSeries.Name = trendBinding.ValueCaption

@@ -65,8 +65,8 @@ Partial Public Class UcWorkspaceTransactionDashboard
         For Each column As DevExpress.XtraGrid.Columns.GridColumn In gvMovement.Columns
             ' Technical fields are hidden before definitions are consulted, so no definition can
             ' expose them.
-            If VelratoWorkspaceUiPolicy.IsTechnicalFieldName(column.FieldName) Then
-                VelratoWorkspaceUiPolicy.HideTechnicalColumn(column)
+            If SilaWorkspaceUiPolicy.IsTechnicalFieldName(column.FieldName) Then
+                SilaWorkspaceUiPolicy.HideTechnicalColumn(column)
                 Continue For
             End If
 

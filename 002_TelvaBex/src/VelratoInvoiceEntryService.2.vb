@@ -268,7 +268,7 @@ WHERE FatoraID=@fatora_id
                     failureMessage = "لم أجد بيانات الفاتورة بعد الحفظ لتوليد PDF."
                     Return Nothing
                 End If
-                Dim exportResult = VelratoInvoiceDetailPdfExporter.Export(table, plan, logContext)
+                Dim exportResult = SilaInvoiceDetailPdfExporter.Export(table, plan, logContext)
                 ' An export counts as done only if the file exists on disk. Only then is the path
                 ' recorded against the invoice.
                 If exportResult IsNot Nothing AndAlso IO.File.Exists(exportResult.DocumentPath) Then

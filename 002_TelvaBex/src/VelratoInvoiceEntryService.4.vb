@@ -302,8 +302,8 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
             SilaInventoryAtomicOperations.RefreshJournal(result.QaidID, c, tx)
         ElseIf leaving.OrderLinkedPermit OrElse leaving.AwaitingPricingReceipt Then
             ' Mode 15 stamps the issue cost before its journal is removed.
-            If leaving.MainFormType = 15 Then VelratoOrderPermitPosting.StampIssueCost(c, tx, leaving.SheetId, leaving.FatoraID)
-            VelratoOrderPermitPosting.RemoveJournal(c, tx, leaving.SheetId, leaving.FatoraID, leaving.QaidID)
+            If leaving.MainFormType = 15 Then SilaOrderPermitPosting.StampIssueCost(c, tx, leaving.SheetId, leaving.FatoraID)
+            SilaOrderPermitPosting.RemoveJournal(c, tx, leaving.SheetId, leaving.FatoraID, leaving.QaidID)
             ' No journal remains for these invoices, so the result carries none.
             result.QaidID = 0
         End If

@@ -32,8 +32,8 @@ Friend NotInheritable Class VelratoNativeInventoryCostReconciliation
         End If
 
         Dim result As DataTable
-        Using VelratoReportStudioService.EnterActor(context)
-            VelratoReportStudioService.Demand(context)
+        Using SilaReportStudioService.EnterActor(context)
+            SilaReportStudioService.Demand(context)
             If Not context.ReportAllowed("BarMakhzonHaraka") OrElse
                Not VelratoModuleAccessService.ScopeAvailable("Inventory") Then
                 Throw New UnauthorizedAccessException("تقرير حركة المخزون غير متاح لهذا المستخدم.")
@@ -71,12 +71,12 @@ Friend NotInheritable Class VelratoNativeInventoryCostReconciliation
             End If
 
             ' Zero ids are passed as Nothing so no dimension is demanded.
-            VelratoReportStudioDimensionValidation.Demand(context, If(cost > 0, cost, CType(Nothing, Long?)), If(project > 0, project, CType(Nothing, Long?)))
+            SilaReportStudioDimensionValidation.Demand(context, If(cost > 0, cost, CType(Nothing, Long?)), If(project > 0, project, CType(Nothing, Long?)))
 
             ' Branch 0 means all branches only for users who may see all branches. Anyone else is
             ' held to the work branch.
             If branch = 0 AndAlso Not context.SeeAllBranches Then branch = context.WorkBranch
-            Dim scope = VelratoFinancialStatementsScopedRead.CaptureScope(context.Source, branch)
+            Dim scope = SilaFinancialStatementsScopedRead.CaptureScope(context.Source, branch)
             If scope.Denied Then Throw New UnauthorizedAccessException(scope.UnavailableReason)
             If scope.UnavailableReason <> "" Then Throw New InvalidOperationException(scope.UnavailableReason)
             Dim scopeParams As List(Of SqlParameter) = Nothing
@@ -95,7 +95,7 @@ Friend NotInheritable Class VelratoNativeInventoryCostReconciliation
 
             Using reads = SilaCapturedFinancialRead.Begin(context)
                 cancellation.ThrowIfCancellationRequested()
-                Dim privacyLevel = VelratoNativeJournalAnalysis.DemandPrivacySession(context)
+                Dim privacyLevel = SilaNativeJournalAnalysis.DemandPrivacySession(context)
                 Dim privacyFilter = ""
                 If privacyLevel >= 0 Then
                     ' The privacy filter is applied only when both document tables have an enabled
@@ -372,14 +372,14 @@ Friend NotInheritable Class VelratoNativeInventoryCostReconciliation
                 result.ExtendedProperties("SliceNote") = "بيع ومردود بيع فقط، بالعملة الأساسية، مقابل أطراف القيد المثبتة تاريخيًا؛ ليست مطابقة رصيد المخزون الختامي مع حسابه."
                 ' The privacy level is read again after all reads. If it changed, the rows may mix
                 ' two levels, so the whole result is refused.
-                If VelratoNativeJournalAnalysis.DemandPrivacySession(context) <> privacyLevel Then
+                If SilaNativeJournalAnalysis.DemandPrivacySession(context) <> privacyLevel Then
                     Throw New UnauthorizedAccessException("تغير نطاق قراءة المستندات؛ أعد فتح التقرير.")
                 End If
                 reads.CompleteRead()
             End Using
         End Using
         ' Demanded again after the actor scope is left, before the result is returned.
-        VelratoReportStudioService.Demand(context)
+        SilaReportStudioService.Demand(context)
         Return result
     End Function
 

@@ -268,7 +268,7 @@ Public NotInheritable Class VelratoStartupCoordinator
                 ' A deferred shell transition can complete after the company was
                 ' closed; never restart user services against a dropped scope.
                 If mainForm.IsDisposed OrElse mainForm.ShellDisplayState = VelratoMainFormShellState.CompanySelection Then Return
-                VelratoRuntimeServiceCoordinator.StartUserScope(mainForm)
+                SilaRuntimeServiceCoordinator.StartUserScope(mainForm)
                 QueueSilentLicenseRefresh(mainForm)
                 StartLicenseMonitor(mainForm)
             End Sub
@@ -456,8 +456,8 @@ Public NotInheritable Class VelratoStartupCoordinator
                 phase = "إغلاق جلسة الشركة السابقة"
                 ' The previous company's services stop and its licence company is cleared before
                 ' the new licence company is selected.
-                VelratoRuntimeServiceCoordinator.StopUserScope(mainForm)
-                Await VelratoRuntimeServiceCoordinator.ResetCompanyScopeAsync()
+                SilaRuntimeServiceCoordinator.StopUserScope(mainForm)
+                Await SilaRuntimeServiceCoordinator.ResetCompanyScopeAsync()
                 VelratoActivationRuntime.ClearLicenseCompany()
                 mainForm.PrepareForReauthentication()
                 phase = "اختيار سياق ترخيص الشركة"
@@ -500,7 +500,7 @@ Public NotInheritable Class VelratoStartupCoordinator
                     SilaBranchStartupIdentity.RememberCurrent(selectedRegistryKey)
                 End If
                 phase = "تحميل إعدادات وخدمات الشركة"
-                VelratoRuntimeServiceCoordinator.StartCompanyScope()
+                SilaRuntimeServiceCoordinator.StartCompanyScope()
                 StartLicenseMonitor(mainForm)
                 phase = "تحميل شاشة الدخول والتحقق من المستخدم"
                 Dim loginForm As New FrmLogin()
@@ -580,7 +580,7 @@ Public NotInheritable Class VelratoStartupCoordinator
             Try
                 ' Read before user services stop, while the current user is still set.
                 RememberCurrentLoginUser()
-                VelratoRuntimeServiceCoordinator.StopUserScope(mainForm)
+                SilaRuntimeServiceCoordinator.StopUserScope(mainForm)
                 mainForm.PrepareForReauthentication()
                 ' The monitor runs while the login dialog is open, so a licence change during
                 ' sign-in still returns to selection.
@@ -690,8 +690,8 @@ Public NotInheritable Class VelratoStartupCoordinator
                 ' just return False.
                 reachedRuntimeHandoff = True
                 stage = "إغلاق خدمات الجلسة السابقة"
-                VelratoRuntimeServiceCoordinator.StopUserScope(mainForm)
-                Await VelratoRuntimeServiceCoordinator.ResetCompanyScopeAsync()
+                SilaRuntimeServiceCoordinator.StopUserScope(mainForm)
+                Await SilaRuntimeServiceCoordinator.ResetCompanyScopeAsync()
                 ' Only a move to a branch clears the licence company at this point.
                 If toLocal Then VelratoActivationRuntime.ClearLicenseCompany()
                 mainForm.PrepareForReauthentication()
@@ -739,8 +739,8 @@ Public NotInheritable Class VelratoStartupCoordinator
             ' A failed move to the online company goes back to the branch copy it left.
             If Not toLocal AndAlso previousCopy IsNot Nothing Then
                 Try
-                    VelratoRuntimeServiceCoordinator.StopUserScope(mainForm)
-                    Await VelratoRuntimeServiceCoordinator.ResetCompanyScopeAsync()
+                    SilaRuntimeServiceCoordinator.StopUserScope(mainForm)
+                    Await SilaRuntimeServiceCoordinator.ResetCompanyScopeAsync()
                     VelratoActivationRuntime.ClearLicenseCompany()
                     mainForm.PrepareForReauthentication()
                     Dim restoreIdentity = SilaBranchStartupIdentity.Resolve(previousCopy, configurationConnection, registryKey, False)
@@ -787,7 +787,7 @@ Public NotInheritable Class VelratoStartupCoordinator
                 "هذا المستخدم أُضيف بعد آخر تحديث للنسخة. ادخل بمستخدم آخر أو انتظر الاتصال.",
                 VelratoOfflineDialogs.DialogIcon.Information)
         End If
-        VelratoRuntimeServiceCoordinator.StartCompanyScope()
+        SilaRuntimeServiceCoordinator.StartCompanyScope()
         StartLicenseMonitor(mainForm)
         Dim loginForm As New FrmLogin()
         Dim result As DialogResult
@@ -823,7 +823,7 @@ Public NotInheritable Class VelratoStartupCoordinator
         If VelratoBranchProfileStore.TryLoad(company) Is Nothing OrElse
            OBJ.SQLconn Is Nothing Then Return
         Try
-            Await VelratoOutageDocuments.ReplayAsync(
+            Await SilaOutageDocuments.ReplayAsync(
                 company, OBJ.SQLconn.ConnectionString)
         Catch ex As Exception When TypeOf ex IsNot
             OutOfMemoryException
@@ -1152,7 +1152,7 @@ Public NotInheritable Class VelratoStartupCoordinator
         Try
             ' Company services are stopped before the current screens so a stopped
             ' code cannot leave protected work running.
-            Await VelratoRuntimeServiceCoordinator.ResetCompanyScopeAsync()
+            Await SilaRuntimeServiceCoordinator.ResetCompanyScopeAsync()
             If mainForm.IsDisposed Then Return
             ShowActivationNotice(mainForm, stoppedResult.Message, "AuthoritativeStop", False)
             Using activateForm As New frmActivate()
@@ -1162,7 +1162,7 @@ Public NotInheritable Class VelratoStartupCoordinator
                 ' and keeps the session.
                 If activateForm.ShowDialog(mainForm) = DialogResult.OK Then
                     If VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False).Status = SilaLocalLicenseInitializationStatus.Ready Then
-                        VelratoRuntimeServiceCoordinator.StartCompanyScope()
+                        SilaRuntimeServiceCoordinator.StartCompanyScope()
                         Return
                     End If
                 End If
@@ -1179,7 +1179,7 @@ Public NotInheritable Class VelratoStartupCoordinator
     Public Shared Async Function SwitchToCompanySelection(mainForm As FrmMain) As Task
         ' Ignored during a startup, a switch, a return or a final exit.
         If _isBusy OrElse _returningToSelection OrElse IsFinalExitRequested Then Return
-        VelratoRuntimeServiceCoordinator.StopUserScope(mainForm)
+        SilaRuntimeServiceCoordinator.StopUserScope(mainForm)
         Await ReturnToCompanySelection(FrmChoseCombany, mainForm)
         ' The cache is cleared only after the session is gone.
         VelratoReadOnlyDataLoader.ClearSessionCache()
@@ -1205,7 +1205,7 @@ Public NotInheritable Class VelratoStartupCoordinator
             ' Refresh work is cancelled before company services reset, so no refresh result lands
             ' on the company being closed.
             CancelSilentLicenseRefresh()
-            Await VelratoRuntimeServiceCoordinator.ResetCompanyScopeAsync()
+            Await SilaRuntimeServiceCoordinator.ResetCompanyScopeAsync()
             VelratoActivationRuntime.ClearLicenseCompany()
             SilaBranchFallback.EndLocalSession()
             SilaBranchFallback.ForgetOnlineSignIn()

@@ -67,7 +67,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim sheetID As Integer = CInt(NumberOf(header, "DocumentType"))
         Dim documentID As Integer = CInt(NumberOf(header, "EsalID"))
         SilaReceiptLifecycle.LockReceipt(c, tx, documentID, sheetID)
-        Dim currentAfterCode As String = VelratoBranchDocPrint.Compute(c, tx, "E"c, key, facts.OriginRef = "")
+        Dim currentAfterCode As String = SilaBranchDocPrint.Compute(c, tx, "E"c, key, facts.OriginRef = "")
         ' Force skips only this staleness check. The period lock, later activity and kind rights
         ' below still apply to an approved retry.
         If Not force AndAlso Not String.Equals(currentAfterCode, facts.Before, StringComparison.Ordinal) Then
@@ -129,7 +129,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                 End If
             End If
             ' The print is recomputed after the write and returned as the new staleness marker.
-            Dim printAfterCode As String = VelratoBranchDocPrint.Compute(c, tx, "E"c, key, True)
+            Dim printAfterCode As String = SilaBranchDocPrint.Compute(c, tx, "E"c, key, True)
             Dim result As New Outcome With {.SheetID = sheetID, .DocumentID = documentID, .DocumentNo = target.DocumentNo,
                 .QaidID = target.QaidID, .Posted = True, .NoSideEffects = True,
                 .ResultCode = If(deleting, BranchDocDeleteKind, BranchDocEditKind),
@@ -365,7 +365,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                 .SheetID = 7777, .DocumentID = workOrder, .ResultCode = "workorder.delete",
                 .ResultJson = BranchDocResultJson(offline, facts, "already_gone", "", Nothing)}
         End If
-        Dim afterCode As String = VelratoBranchDocPrint.ComputeWorkOrder(c, tx, workOrder)
+        Dim afterCode As String = SilaBranchDocPrint.ComputeWorkOrder(c, tx, workOrder)
         ' Force skips only the staleness check. The movement and right checks below still run on
         ' approval.
         If Not force AndAlso Not String.Equals(afterCode, before, StringComparison.Ordinal) Then

@@ -1525,22 +1525,22 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
         ' Each section runs as its own load with its own parameter list. The results come back in
         ' argument order, so the loads(0) to loads(5) indexes below depend on this order.
         Dim loads = Await Task.WhenAll(
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "Invoices.Metrics", invoiceMetricsQuery, QueryParameters(context),
                 "تعذر تحميل مؤشرات الفواتير.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "Invoices.PreviousPeriod", previousComparisonQuery, QueryParameters(context),
                 "تعذر تحميل مقارنة الفترة السابقة.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "Invoices.Trend", trendQuery, QueryParameters(context),
                 "تعذر تحميل الرسم البياني للفواتير.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "Invoices.PrimaryAnalysis", accountQuery, QueryParameters(context),
                 "تعذر تحميل تحليل العملاء أو الموردين.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "Invoices.PaymentMethods", paymentMethodsQuery, QueryParameters(context),
                 "تعذر تحميل تحليل وسائل الدفع.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "Invoices.Margin", invoiceMarginQuery, QueryParameters(context),
                 "تعذر تحميل هامش الفواتير.", cancellationToken))
         ' Checked after all loads finish, so a cancelled request never builds or returns a
@@ -1746,13 +1746,13 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
                          "ORDER BY DocumentCount DESC,AccountName"
 
         Dim loads = Await Task.WhenAll(
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "StockDocuments.Metrics", metricsQuery, QueryParameters(context),
                 "تعذر تحميل مؤشرات المستندات المخزنية.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "StockDocuments.Trend", trendQuery, QueryParameters(context),
                 "تعذر تحميل الرسم البياني للمستندات المخزنية.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "StockDocuments.TopItems", itemsQuery, QueryParameters(context),
                 "تعذر تحميل تحليل الأصناف الأكثر حركة.", cancellationToken))
         Dim metricResult = loads(0)
@@ -1834,13 +1834,13 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
                          "ORDER BY DocumentCount DESC,AccountName"
 
         Dim loads = Await Task.WhenAll(
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "Manufacturing.Metrics", metricsQuery, QueryParameters(context),
                 "تعذر تحميل مؤشرات التصنيع وأوامر العمل.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "Manufacturing.Trend", trendQuery, QueryParameters(context),
                 "تعذر تحميل الرسم البياني للتصنيع.", cancellationToken),
-            VelratoWorkspaceSectionDataLoader.LoadAsync(
+            SilaWorkspaceSectionDataLoader.LoadAsync(
                 "Manufacturing.TopItems", itemsQuery, QueryParameters(context),
                 "تعذر تحميل تحليل أصناف التصنيع الأكثر حركة.", cancellationToken))
         Dim metricResult = loads(0)
