@@ -843,7 +843,6 @@ Partial Class FrmMain
         '
         'BarMarbleSettings
         '
-        Me.BarMarbleSettings.Caption = "DerivedPermission: يتبع تفعيل نشاط الرخام وصلاحية إدارة الإعدادات BarSetting، بلا عمود صلاحية"
         Me.BarMarbleSettings.Id = 88
         Me.BarMarbleSettings.Name = "BarMarbleSettings"
         '
