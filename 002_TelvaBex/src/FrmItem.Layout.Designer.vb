@@ -2835,6 +2835,10 @@ Partial Class FrmItem
         Me.ItemFilterContextMenu.Manager = Me.BarManager1
         Me.ItemFilterContextMenu.Name = "ItemFilterContextMenu"
         '
+        'TxtItemBarcode
+        '
+        Me.TxtItemBarcode.Tag = "CLEAR"
+        '
         'FrmItem
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
