@@ -3973,6 +3973,7 @@ Partial Class FrmFatora
         Me.Controls.Add(Me.BarDockControl5)
         Me.KeyPreview = True
         Me.Name = "FrmFatora"
+        Me.Tag = "الفواتير"
         Me.RightToLeft = System.Windows.Forms.RightToLeft.Yes
         Me.RightToLeftLayout = True
         Me.ResumeLayout(False)
