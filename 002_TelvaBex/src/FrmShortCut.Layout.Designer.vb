@@ -789,183 +789,93 @@ Partial Class FrmShortCut
         Me.XtraTabPage1.Controls.Add(Me.SimpleButton210)
         Me.XtraTabPage1.Name = "XtraTabPage1"
         Me.XtraTabPage1.Text = "الصفحة رقم 1"
-        '
-        'SimpleButton1
-        '
         Me.SimpleButton1.Location = New System.Drawing.Point(10, 10)
         Me.SimpleButton1.Name = "SimpleButton1"
         Me.SimpleButton1.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton2
-        '
         Me.SimpleButton2.Location = New System.Drawing.Point(136, 10)
         Me.SimpleButton2.Name = "SimpleButton2"
         Me.SimpleButton2.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton3
-        '
         Me.SimpleButton3.Location = New System.Drawing.Point(262, 10)
         Me.SimpleButton3.Name = "SimpleButton3"
         Me.SimpleButton3.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton4
-        '
         Me.SimpleButton4.Location = New System.Drawing.Point(388, 10)
         Me.SimpleButton4.Name = "SimpleButton4"
         Me.SimpleButton4.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton5
-        '
         Me.SimpleButton5.Location = New System.Drawing.Point(514, 10)
         Me.SimpleButton5.Name = "SimpleButton5"
         Me.SimpleButton5.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton6
-        '
         Me.SimpleButton6.Location = New System.Drawing.Point(640, 10)
         Me.SimpleButton6.Name = "SimpleButton6"
         Me.SimpleButton6.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton7
-        '
         Me.SimpleButton7.Location = New System.Drawing.Point(10, 86)
         Me.SimpleButton7.Name = "SimpleButton7"
         Me.SimpleButton7.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton8
-        '
         Me.SimpleButton8.Location = New System.Drawing.Point(136, 86)
         Me.SimpleButton8.Name = "SimpleButton8"
         Me.SimpleButton8.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton9
-        '
         Me.SimpleButton9.Location = New System.Drawing.Point(262, 86)
         Me.SimpleButton9.Name = "SimpleButton9"
         Me.SimpleButton9.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton10
-        '
         Me.SimpleButton10.Location = New System.Drawing.Point(388, 86)
         Me.SimpleButton10.Name = "SimpleButton10"
         Me.SimpleButton10.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton11
-        '
         Me.SimpleButton11.Location = New System.Drawing.Point(514, 86)
         Me.SimpleButton11.Name = "SimpleButton11"
         Me.SimpleButton11.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton12
-        '
         Me.SimpleButton12.Location = New System.Drawing.Point(640, 86)
         Me.SimpleButton12.Name = "SimpleButton12"
         Me.SimpleButton12.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton13
-        '
         Me.SimpleButton13.Location = New System.Drawing.Point(10, 162)
         Me.SimpleButton13.Name = "SimpleButton13"
         Me.SimpleButton13.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton14
-        '
         Me.SimpleButton14.Location = New System.Drawing.Point(136, 162)
         Me.SimpleButton14.Name = "SimpleButton14"
         Me.SimpleButton14.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton15
-        '
         Me.SimpleButton15.Location = New System.Drawing.Point(262, 162)
         Me.SimpleButton15.Name = "SimpleButton15"
         Me.SimpleButton15.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton16
-        '
         Me.SimpleButton16.Location = New System.Drawing.Point(388, 162)
         Me.SimpleButton16.Name = "SimpleButton16"
         Me.SimpleButton16.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton17
-        '
         Me.SimpleButton17.Location = New System.Drawing.Point(514, 162)
         Me.SimpleButton17.Name = "SimpleButton17"
         Me.SimpleButton17.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton18
-        '
         Me.SimpleButton18.Location = New System.Drawing.Point(640, 162)
         Me.SimpleButton18.Name = "SimpleButton18"
         Me.SimpleButton18.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton19
-        '
         Me.SimpleButton19.Location = New System.Drawing.Point(10, 238)
         Me.SimpleButton19.Name = "SimpleButton19"
         Me.SimpleButton19.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton20
-        '
         Me.SimpleButton20.Location = New System.Drawing.Point(136, 238)
         Me.SimpleButton20.Name = "SimpleButton20"
         Me.SimpleButton20.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton201
-        '
         Me.SimpleButton201.Location = New System.Drawing.Point(262, 238)
         Me.SimpleButton201.Name = "SimpleButton201"
         Me.SimpleButton201.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton202
-        '
         Me.SimpleButton202.Location = New System.Drawing.Point(388, 238)
         Me.SimpleButton202.Name = "SimpleButton202"
         Me.SimpleButton202.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton203
-        '
         Me.SimpleButton203.Location = New System.Drawing.Point(514, 238)
         Me.SimpleButton203.Name = "SimpleButton203"
         Me.SimpleButton203.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton204
-        '
         Me.SimpleButton204.Location = New System.Drawing.Point(640, 238)
         Me.SimpleButton204.Name = "SimpleButton204"
         Me.SimpleButton204.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton205
-        '
         Me.SimpleButton205.Location = New System.Drawing.Point(10, 314)
         Me.SimpleButton205.Name = "SimpleButton205"
         Me.SimpleButton205.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton206
-        '
         Me.SimpleButton206.Location = New System.Drawing.Point(136, 314)
         Me.SimpleButton206.Name = "SimpleButton206"
         Me.SimpleButton206.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton207
-        '
         Me.SimpleButton207.Location = New System.Drawing.Point(262, 314)
         Me.SimpleButton207.Name = "SimpleButton207"
         Me.SimpleButton207.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton208
-        '
         Me.SimpleButton208.Location = New System.Drawing.Point(388, 314)
         Me.SimpleButton208.Name = "SimpleButton208"
         Me.SimpleButton208.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton209
-        '
         Me.SimpleButton209.Location = New System.Drawing.Point(514, 314)
         Me.SimpleButton209.Name = "SimpleButton209"
         Me.SimpleButton209.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton210
-        '
         Me.SimpleButton210.Location = New System.Drawing.Point(640, 314)
         Me.SimpleButton210.Name = "SimpleButton210"
         Me.SimpleButton210.Size = New System.Drawing.Size(120, 70)
@@ -1004,183 +914,93 @@ Partial Class FrmShortCut
         Me.XtraTabPage2.Controls.Add(Me.SimpleButton220)
         Me.XtraTabPage2.Name = "XtraTabPage2"
         Me.XtraTabPage2.Text = "الصفحة رقم 2"
-        '
-        'SimpleButton21
-        '
         Me.SimpleButton21.Location = New System.Drawing.Point(10, 10)
         Me.SimpleButton21.Name = "SimpleButton21"
         Me.SimpleButton21.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton22
-        '
         Me.SimpleButton22.Location = New System.Drawing.Point(136, 10)
         Me.SimpleButton22.Name = "SimpleButton22"
         Me.SimpleButton22.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton23
-        '
         Me.SimpleButton23.Location = New System.Drawing.Point(262, 10)
         Me.SimpleButton23.Name = "SimpleButton23"
         Me.SimpleButton23.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton24
-        '
         Me.SimpleButton24.Location = New System.Drawing.Point(388, 10)
         Me.SimpleButton24.Name = "SimpleButton24"
         Me.SimpleButton24.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton25
-        '
         Me.SimpleButton25.Location = New System.Drawing.Point(514, 10)
         Me.SimpleButton25.Name = "SimpleButton25"
         Me.SimpleButton25.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton26
-        '
         Me.SimpleButton26.Location = New System.Drawing.Point(640, 10)
         Me.SimpleButton26.Name = "SimpleButton26"
         Me.SimpleButton26.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton27
-        '
         Me.SimpleButton27.Location = New System.Drawing.Point(10, 86)
         Me.SimpleButton27.Name = "SimpleButton27"
         Me.SimpleButton27.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton28
-        '
         Me.SimpleButton28.Location = New System.Drawing.Point(136, 86)
         Me.SimpleButton28.Name = "SimpleButton28"
         Me.SimpleButton28.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton29
-        '
         Me.SimpleButton29.Location = New System.Drawing.Point(262, 86)
         Me.SimpleButton29.Name = "SimpleButton29"
         Me.SimpleButton29.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton30
-        '
         Me.SimpleButton30.Location = New System.Drawing.Point(388, 86)
         Me.SimpleButton30.Name = "SimpleButton30"
         Me.SimpleButton30.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton31
-        '
         Me.SimpleButton31.Location = New System.Drawing.Point(514, 86)
         Me.SimpleButton31.Name = "SimpleButton31"
         Me.SimpleButton31.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton32
-        '
         Me.SimpleButton32.Location = New System.Drawing.Point(640, 86)
         Me.SimpleButton32.Name = "SimpleButton32"
         Me.SimpleButton32.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton33
-        '
         Me.SimpleButton33.Location = New System.Drawing.Point(10, 162)
         Me.SimpleButton33.Name = "SimpleButton33"
         Me.SimpleButton33.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton34
-        '
         Me.SimpleButton34.Location = New System.Drawing.Point(136, 162)
         Me.SimpleButton34.Name = "SimpleButton34"
         Me.SimpleButton34.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton35
-        '
         Me.SimpleButton35.Location = New System.Drawing.Point(262, 162)
         Me.SimpleButton35.Name = "SimpleButton35"
         Me.SimpleButton35.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton36
-        '
         Me.SimpleButton36.Location = New System.Drawing.Point(388, 162)
         Me.SimpleButton36.Name = "SimpleButton36"
         Me.SimpleButton36.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton37
-        '
         Me.SimpleButton37.Location = New System.Drawing.Point(514, 162)
         Me.SimpleButton37.Name = "SimpleButton37"
         Me.SimpleButton37.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton38
-        '
         Me.SimpleButton38.Location = New System.Drawing.Point(640, 162)
         Me.SimpleButton38.Name = "SimpleButton38"
         Me.SimpleButton38.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton39
-        '
         Me.SimpleButton39.Location = New System.Drawing.Point(10, 238)
         Me.SimpleButton39.Name = "SimpleButton39"
         Me.SimpleButton39.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton40
-        '
         Me.SimpleButton40.Location = New System.Drawing.Point(136, 238)
         Me.SimpleButton40.Name = "SimpleButton40"
         Me.SimpleButton40.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton211
-        '
         Me.SimpleButton211.Location = New System.Drawing.Point(262, 238)
         Me.SimpleButton211.Name = "SimpleButton211"
         Me.SimpleButton211.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton212
-        '
         Me.SimpleButton212.Location = New System.Drawing.Point(388, 238)
         Me.SimpleButton212.Name = "SimpleButton212"
         Me.SimpleButton212.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton213
-        '
         Me.SimpleButton213.Location = New System.Drawing.Point(514, 238)
         Me.SimpleButton213.Name = "SimpleButton213"
         Me.SimpleButton213.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton214
-        '
         Me.SimpleButton214.Location = New System.Drawing.Point(640, 238)
         Me.SimpleButton214.Name = "SimpleButton214"
         Me.SimpleButton214.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton215
-        '
         Me.SimpleButton215.Location = New System.Drawing.Point(10, 314)
         Me.SimpleButton215.Name = "SimpleButton215"
         Me.SimpleButton215.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton216
-        '
         Me.SimpleButton216.Location = New System.Drawing.Point(136, 314)
         Me.SimpleButton216.Name = "SimpleButton216"
         Me.SimpleButton216.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton217
-        '
         Me.SimpleButton217.Location = New System.Drawing.Point(262, 314)
         Me.SimpleButton217.Name = "SimpleButton217"
         Me.SimpleButton217.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton218
-        '
         Me.SimpleButton218.Location = New System.Drawing.Point(388, 314)
         Me.SimpleButton218.Name = "SimpleButton218"
         Me.SimpleButton218.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton219
-        '
         Me.SimpleButton219.Location = New System.Drawing.Point(514, 314)
         Me.SimpleButton219.Name = "SimpleButton219"
         Me.SimpleButton219.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton220
-        '
         Me.SimpleButton220.Location = New System.Drawing.Point(640, 314)
         Me.SimpleButton220.Name = "SimpleButton220"
         Me.SimpleButton220.Size = New System.Drawing.Size(120, 70)
@@ -1219,183 +1039,93 @@ Partial Class FrmShortCut
         Me.XtraTabPage3.Controls.Add(Me.SimpleButton230)
         Me.XtraTabPage3.Name = "XtraTabPage3"
         Me.XtraTabPage3.Text = "الصفحة رقم 3"
-        '
-        'SimpleButton41
-        '
         Me.SimpleButton41.Location = New System.Drawing.Point(10, 10)
         Me.SimpleButton41.Name = "SimpleButton41"
         Me.SimpleButton41.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton42
-        '
         Me.SimpleButton42.Location = New System.Drawing.Point(136, 10)
         Me.SimpleButton42.Name = "SimpleButton42"
         Me.SimpleButton42.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton43
-        '
         Me.SimpleButton43.Location = New System.Drawing.Point(262, 10)
         Me.SimpleButton43.Name = "SimpleButton43"
         Me.SimpleButton43.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton44
-        '
         Me.SimpleButton44.Location = New System.Drawing.Point(388, 10)
         Me.SimpleButton44.Name = "SimpleButton44"
         Me.SimpleButton44.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton45
-        '
         Me.SimpleButton45.Location = New System.Drawing.Point(514, 10)
         Me.SimpleButton45.Name = "SimpleButton45"
         Me.SimpleButton45.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton46
-        '
         Me.SimpleButton46.Location = New System.Drawing.Point(640, 10)
         Me.SimpleButton46.Name = "SimpleButton46"
         Me.SimpleButton46.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton47
-        '
         Me.SimpleButton47.Location = New System.Drawing.Point(10, 86)
         Me.SimpleButton47.Name = "SimpleButton47"
         Me.SimpleButton47.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton48
-        '
         Me.SimpleButton48.Location = New System.Drawing.Point(136, 86)
         Me.SimpleButton48.Name = "SimpleButton48"
         Me.SimpleButton48.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton49
-        '
         Me.SimpleButton49.Location = New System.Drawing.Point(262, 86)
         Me.SimpleButton49.Name = "SimpleButton49"
         Me.SimpleButton49.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton50
-        '
         Me.SimpleButton50.Location = New System.Drawing.Point(388, 86)
         Me.SimpleButton50.Name = "SimpleButton50"
         Me.SimpleButton50.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton51
-        '
         Me.SimpleButton51.Location = New System.Drawing.Point(514, 86)
         Me.SimpleButton51.Name = "SimpleButton51"
         Me.SimpleButton51.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton52
-        '
         Me.SimpleButton52.Location = New System.Drawing.Point(640, 86)
         Me.SimpleButton52.Name = "SimpleButton52"
         Me.SimpleButton52.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton53
-        '
         Me.SimpleButton53.Location = New System.Drawing.Point(10, 162)
         Me.SimpleButton53.Name = "SimpleButton53"
         Me.SimpleButton53.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton54
-        '
         Me.SimpleButton54.Location = New System.Drawing.Point(136, 162)
         Me.SimpleButton54.Name = "SimpleButton54"
         Me.SimpleButton54.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton55
-        '
         Me.SimpleButton55.Location = New System.Drawing.Point(262, 162)
         Me.SimpleButton55.Name = "SimpleButton55"
         Me.SimpleButton55.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton56
-        '
         Me.SimpleButton56.Location = New System.Drawing.Point(388, 162)
         Me.SimpleButton56.Name = "SimpleButton56"
         Me.SimpleButton56.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton57
-        '
         Me.SimpleButton57.Location = New System.Drawing.Point(514, 162)
         Me.SimpleButton57.Name = "SimpleButton57"
         Me.SimpleButton57.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton58
-        '
         Me.SimpleButton58.Location = New System.Drawing.Point(640, 162)
         Me.SimpleButton58.Name = "SimpleButton58"
         Me.SimpleButton58.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton59
-        '
         Me.SimpleButton59.Location = New System.Drawing.Point(10, 238)
         Me.SimpleButton59.Name = "SimpleButton59"
         Me.SimpleButton59.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton60
-        '
         Me.SimpleButton60.Location = New System.Drawing.Point(136, 238)
         Me.SimpleButton60.Name = "SimpleButton60"
         Me.SimpleButton60.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton221
-        '
         Me.SimpleButton221.Location = New System.Drawing.Point(262, 238)
         Me.SimpleButton221.Name = "SimpleButton221"
         Me.SimpleButton221.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton222
-        '
         Me.SimpleButton222.Location = New System.Drawing.Point(388, 238)
         Me.SimpleButton222.Name = "SimpleButton222"
         Me.SimpleButton222.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton223
-        '
         Me.SimpleButton223.Location = New System.Drawing.Point(514, 238)
         Me.SimpleButton223.Name = "SimpleButton223"
         Me.SimpleButton223.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton224
-        '
         Me.SimpleButton224.Location = New System.Drawing.Point(640, 238)
         Me.SimpleButton224.Name = "SimpleButton224"
         Me.SimpleButton224.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton225
-        '
         Me.SimpleButton225.Location = New System.Drawing.Point(10, 314)
         Me.SimpleButton225.Name = "SimpleButton225"
         Me.SimpleButton225.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton226
-        '
         Me.SimpleButton226.Location = New System.Drawing.Point(136, 314)
         Me.SimpleButton226.Name = "SimpleButton226"
         Me.SimpleButton226.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton227
-        '
         Me.SimpleButton227.Location = New System.Drawing.Point(262, 314)
         Me.SimpleButton227.Name = "SimpleButton227"
         Me.SimpleButton227.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton228
-        '
         Me.SimpleButton228.Location = New System.Drawing.Point(388, 314)
         Me.SimpleButton228.Name = "SimpleButton228"
         Me.SimpleButton228.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton229
-        '
         Me.SimpleButton229.Location = New System.Drawing.Point(514, 314)
         Me.SimpleButton229.Name = "SimpleButton229"
         Me.SimpleButton229.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton230
-        '
         Me.SimpleButton230.Location = New System.Drawing.Point(640, 314)
         Me.SimpleButton230.Name = "SimpleButton230"
         Me.SimpleButton230.Size = New System.Drawing.Size(120, 70)
@@ -1434,183 +1164,93 @@ Partial Class FrmShortCut
         Me.XtraTabPage4.Controls.Add(Me.SimpleButton240)
         Me.XtraTabPage4.Name = "XtraTabPage4"
         Me.XtraTabPage4.Text = "الصفحة رقم 4"
-        '
-        'SimpleButton61
-        '
         Me.SimpleButton61.Location = New System.Drawing.Point(10, 10)
         Me.SimpleButton61.Name = "SimpleButton61"
         Me.SimpleButton61.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton62
-        '
         Me.SimpleButton62.Location = New System.Drawing.Point(136, 10)
         Me.SimpleButton62.Name = "SimpleButton62"
         Me.SimpleButton62.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton63
-        '
         Me.SimpleButton63.Location = New System.Drawing.Point(262, 10)
         Me.SimpleButton63.Name = "SimpleButton63"
         Me.SimpleButton63.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton64
-        '
         Me.SimpleButton64.Location = New System.Drawing.Point(388, 10)
         Me.SimpleButton64.Name = "SimpleButton64"
         Me.SimpleButton64.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton65
-        '
         Me.SimpleButton65.Location = New System.Drawing.Point(514, 10)
         Me.SimpleButton65.Name = "SimpleButton65"
         Me.SimpleButton65.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton66
-        '
         Me.SimpleButton66.Location = New System.Drawing.Point(640, 10)
         Me.SimpleButton66.Name = "SimpleButton66"
         Me.SimpleButton66.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton67
-        '
         Me.SimpleButton67.Location = New System.Drawing.Point(10, 86)
         Me.SimpleButton67.Name = "SimpleButton67"
         Me.SimpleButton67.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton68
-        '
         Me.SimpleButton68.Location = New System.Drawing.Point(136, 86)
         Me.SimpleButton68.Name = "SimpleButton68"
         Me.SimpleButton68.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton69
-        '
         Me.SimpleButton69.Location = New System.Drawing.Point(262, 86)
         Me.SimpleButton69.Name = "SimpleButton69"
         Me.SimpleButton69.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton70
-        '
         Me.SimpleButton70.Location = New System.Drawing.Point(388, 86)
         Me.SimpleButton70.Name = "SimpleButton70"
         Me.SimpleButton70.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton71
-        '
         Me.SimpleButton71.Location = New System.Drawing.Point(514, 86)
         Me.SimpleButton71.Name = "SimpleButton71"
         Me.SimpleButton71.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton72
-        '
         Me.SimpleButton72.Location = New System.Drawing.Point(640, 86)
         Me.SimpleButton72.Name = "SimpleButton72"
         Me.SimpleButton72.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton73
-        '
         Me.SimpleButton73.Location = New System.Drawing.Point(10, 162)
         Me.SimpleButton73.Name = "SimpleButton73"
         Me.SimpleButton73.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton74
-        '
         Me.SimpleButton74.Location = New System.Drawing.Point(136, 162)
         Me.SimpleButton74.Name = "SimpleButton74"
         Me.SimpleButton74.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton75
-        '
         Me.SimpleButton75.Location = New System.Drawing.Point(262, 162)
         Me.SimpleButton75.Name = "SimpleButton75"
         Me.SimpleButton75.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton76
-        '
         Me.SimpleButton76.Location = New System.Drawing.Point(388, 162)
         Me.SimpleButton76.Name = "SimpleButton76"
         Me.SimpleButton76.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton77
-        '
         Me.SimpleButton77.Location = New System.Drawing.Point(514, 162)
         Me.SimpleButton77.Name = "SimpleButton77"
         Me.SimpleButton77.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton78
-        '
         Me.SimpleButton78.Location = New System.Drawing.Point(640, 162)
         Me.SimpleButton78.Name = "SimpleButton78"
         Me.SimpleButton78.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton79
-        '
         Me.SimpleButton79.Location = New System.Drawing.Point(10, 238)
         Me.SimpleButton79.Name = "SimpleButton79"
         Me.SimpleButton79.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton80
-        '
         Me.SimpleButton80.Location = New System.Drawing.Point(136, 238)
         Me.SimpleButton80.Name = "SimpleButton80"
         Me.SimpleButton80.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton231
-        '
         Me.SimpleButton231.Location = New System.Drawing.Point(262, 238)
         Me.SimpleButton231.Name = "SimpleButton231"
         Me.SimpleButton231.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton232
-        '
         Me.SimpleButton232.Location = New System.Drawing.Point(388, 238)
         Me.SimpleButton232.Name = "SimpleButton232"
         Me.SimpleButton232.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton233
-        '
         Me.SimpleButton233.Location = New System.Drawing.Point(514, 238)
         Me.SimpleButton233.Name = "SimpleButton233"
         Me.SimpleButton233.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton234
-        '
         Me.SimpleButton234.Location = New System.Drawing.Point(640, 238)
         Me.SimpleButton234.Name = "SimpleButton234"
         Me.SimpleButton234.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton235
-        '
         Me.SimpleButton235.Location = New System.Drawing.Point(10, 314)
         Me.SimpleButton235.Name = "SimpleButton235"
         Me.SimpleButton235.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton236
-        '
         Me.SimpleButton236.Location = New System.Drawing.Point(136, 314)
         Me.SimpleButton236.Name = "SimpleButton236"
         Me.SimpleButton236.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton237
-        '
         Me.SimpleButton237.Location = New System.Drawing.Point(262, 314)
         Me.SimpleButton237.Name = "SimpleButton237"
         Me.SimpleButton237.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton238
-        '
         Me.SimpleButton238.Location = New System.Drawing.Point(388, 314)
         Me.SimpleButton238.Name = "SimpleButton238"
         Me.SimpleButton238.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton239
-        '
         Me.SimpleButton239.Location = New System.Drawing.Point(514, 314)
         Me.SimpleButton239.Name = "SimpleButton239"
         Me.SimpleButton239.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton240
-        '
         Me.SimpleButton240.Location = New System.Drawing.Point(640, 314)
         Me.SimpleButton240.Name = "SimpleButton240"
         Me.SimpleButton240.Size = New System.Drawing.Size(120, 70)
@@ -1649,183 +1289,93 @@ Partial Class FrmShortCut
         Me.XtraTabPage5.Controls.Add(Me.SimpleButton250)
         Me.XtraTabPage5.Name = "XtraTabPage5"
         Me.XtraTabPage5.Text = "الصفحة رقم 5"
-        '
-        'SimpleButton81
-        '
         Me.SimpleButton81.Location = New System.Drawing.Point(10, 10)
         Me.SimpleButton81.Name = "SimpleButton81"
         Me.SimpleButton81.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton82
-        '
         Me.SimpleButton82.Location = New System.Drawing.Point(136, 10)
         Me.SimpleButton82.Name = "SimpleButton82"
         Me.SimpleButton82.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton83
-        '
         Me.SimpleButton83.Location = New System.Drawing.Point(262, 10)
         Me.SimpleButton83.Name = "SimpleButton83"
         Me.SimpleButton83.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton84
-        '
         Me.SimpleButton84.Location = New System.Drawing.Point(388, 10)
         Me.SimpleButton84.Name = "SimpleButton84"
         Me.SimpleButton84.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton85
-        '
         Me.SimpleButton85.Location = New System.Drawing.Point(514, 10)
         Me.SimpleButton85.Name = "SimpleButton85"
         Me.SimpleButton85.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton86
-        '
         Me.SimpleButton86.Location = New System.Drawing.Point(640, 10)
         Me.SimpleButton86.Name = "SimpleButton86"
         Me.SimpleButton86.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton87
-        '
         Me.SimpleButton87.Location = New System.Drawing.Point(10, 86)
         Me.SimpleButton87.Name = "SimpleButton87"
         Me.SimpleButton87.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton88
-        '
         Me.SimpleButton88.Location = New System.Drawing.Point(136, 86)
         Me.SimpleButton88.Name = "SimpleButton88"
         Me.SimpleButton88.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton89
-        '
         Me.SimpleButton89.Location = New System.Drawing.Point(262, 86)
         Me.SimpleButton89.Name = "SimpleButton89"
         Me.SimpleButton89.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton90
-        '
         Me.SimpleButton90.Location = New System.Drawing.Point(388, 86)
         Me.SimpleButton90.Name = "SimpleButton90"
         Me.SimpleButton90.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton91
-        '
         Me.SimpleButton91.Location = New System.Drawing.Point(514, 86)
         Me.SimpleButton91.Name = "SimpleButton91"
         Me.SimpleButton91.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton92
-        '
         Me.SimpleButton92.Location = New System.Drawing.Point(640, 86)
         Me.SimpleButton92.Name = "SimpleButton92"
         Me.SimpleButton92.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton93
-        '
         Me.SimpleButton93.Location = New System.Drawing.Point(10, 162)
         Me.SimpleButton93.Name = "SimpleButton93"
         Me.SimpleButton93.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton94
-        '
         Me.SimpleButton94.Location = New System.Drawing.Point(136, 162)
         Me.SimpleButton94.Name = "SimpleButton94"
         Me.SimpleButton94.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton95
-        '
         Me.SimpleButton95.Location = New System.Drawing.Point(262, 162)
         Me.SimpleButton95.Name = "SimpleButton95"
         Me.SimpleButton95.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton96
-        '
         Me.SimpleButton96.Location = New System.Drawing.Point(388, 162)
         Me.SimpleButton96.Name = "SimpleButton96"
         Me.SimpleButton96.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton97
-        '
         Me.SimpleButton97.Location = New System.Drawing.Point(514, 162)
         Me.SimpleButton97.Name = "SimpleButton97"
         Me.SimpleButton97.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton98
-        '
         Me.SimpleButton98.Location = New System.Drawing.Point(640, 162)
         Me.SimpleButton98.Name = "SimpleButton98"
         Me.SimpleButton98.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton99
-        '
         Me.SimpleButton99.Location = New System.Drawing.Point(10, 238)
         Me.SimpleButton99.Name = "SimpleButton99"
         Me.SimpleButton99.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton100
-        '
         Me.SimpleButton100.Location = New System.Drawing.Point(136, 238)
         Me.SimpleButton100.Name = "SimpleButton100"
         Me.SimpleButton100.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton241
-        '
         Me.SimpleButton241.Location = New System.Drawing.Point(262, 238)
         Me.SimpleButton241.Name = "SimpleButton241"
         Me.SimpleButton241.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton242
-        '
         Me.SimpleButton242.Location = New System.Drawing.Point(388, 238)
         Me.SimpleButton242.Name = "SimpleButton242"
         Me.SimpleButton242.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton243
-        '
         Me.SimpleButton243.Location = New System.Drawing.Point(514, 238)
         Me.SimpleButton243.Name = "SimpleButton243"
         Me.SimpleButton243.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton244
-        '
         Me.SimpleButton244.Location = New System.Drawing.Point(640, 238)
         Me.SimpleButton244.Name = "SimpleButton244"
         Me.SimpleButton244.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton245
-        '
         Me.SimpleButton245.Location = New System.Drawing.Point(10, 314)
         Me.SimpleButton245.Name = "SimpleButton245"
         Me.SimpleButton245.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton246
-        '
         Me.SimpleButton246.Location = New System.Drawing.Point(136, 314)
         Me.SimpleButton246.Name = "SimpleButton246"
         Me.SimpleButton246.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton247
-        '
         Me.SimpleButton247.Location = New System.Drawing.Point(262, 314)
         Me.SimpleButton247.Name = "SimpleButton247"
         Me.SimpleButton247.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton248
-        '
         Me.SimpleButton248.Location = New System.Drawing.Point(388, 314)
         Me.SimpleButton248.Name = "SimpleButton248"
         Me.SimpleButton248.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton249
-        '
         Me.SimpleButton249.Location = New System.Drawing.Point(514, 314)
         Me.SimpleButton249.Name = "SimpleButton249"
         Me.SimpleButton249.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton250
-        '
         Me.SimpleButton250.Location = New System.Drawing.Point(640, 314)
         Me.SimpleButton250.Name = "SimpleButton250"
         Me.SimpleButton250.Size = New System.Drawing.Size(120, 70)
@@ -1864,183 +1414,93 @@ Partial Class FrmShortCut
         Me.XtraTabPage6.Controls.Add(Me.SimpleButton260)
         Me.XtraTabPage6.Name = "XtraTabPage6"
         Me.XtraTabPage6.Text = "الصفحة رقم 6"
-        '
-        'SimpleButton101
-        '
         Me.SimpleButton101.Location = New System.Drawing.Point(10, 10)
         Me.SimpleButton101.Name = "SimpleButton101"
         Me.SimpleButton101.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton102
-        '
         Me.SimpleButton102.Location = New System.Drawing.Point(136, 10)
         Me.SimpleButton102.Name = "SimpleButton102"
         Me.SimpleButton102.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton103
-        '
         Me.SimpleButton103.Location = New System.Drawing.Point(262, 10)
         Me.SimpleButton103.Name = "SimpleButton103"
         Me.SimpleButton103.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton104
-        '
         Me.SimpleButton104.Location = New System.Drawing.Point(388, 10)
         Me.SimpleButton104.Name = "SimpleButton104"
         Me.SimpleButton104.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton105
-        '
         Me.SimpleButton105.Location = New System.Drawing.Point(514, 10)
         Me.SimpleButton105.Name = "SimpleButton105"
         Me.SimpleButton105.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton106
-        '
         Me.SimpleButton106.Location = New System.Drawing.Point(640, 10)
         Me.SimpleButton106.Name = "SimpleButton106"
         Me.SimpleButton106.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton107
-        '
         Me.SimpleButton107.Location = New System.Drawing.Point(10, 86)
         Me.SimpleButton107.Name = "SimpleButton107"
         Me.SimpleButton107.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton108
-        '
         Me.SimpleButton108.Location = New System.Drawing.Point(136, 86)
         Me.SimpleButton108.Name = "SimpleButton108"
         Me.SimpleButton108.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton109
-        '
         Me.SimpleButton109.Location = New System.Drawing.Point(262, 86)
         Me.SimpleButton109.Name = "SimpleButton109"
         Me.SimpleButton109.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton110
-        '
         Me.SimpleButton110.Location = New System.Drawing.Point(388, 86)
         Me.SimpleButton110.Name = "SimpleButton110"
         Me.SimpleButton110.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton111
-        '
         Me.SimpleButton111.Location = New System.Drawing.Point(514, 86)
         Me.SimpleButton111.Name = "SimpleButton111"
         Me.SimpleButton111.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton112
-        '
         Me.SimpleButton112.Location = New System.Drawing.Point(640, 86)
         Me.SimpleButton112.Name = "SimpleButton112"
         Me.SimpleButton112.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton113
-        '
         Me.SimpleButton113.Location = New System.Drawing.Point(10, 162)
         Me.SimpleButton113.Name = "SimpleButton113"
         Me.SimpleButton113.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton114
-        '
         Me.SimpleButton114.Location = New System.Drawing.Point(136, 162)
         Me.SimpleButton114.Name = "SimpleButton114"
         Me.SimpleButton114.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton115
-        '
         Me.SimpleButton115.Location = New System.Drawing.Point(262, 162)
         Me.SimpleButton115.Name = "SimpleButton115"
         Me.SimpleButton115.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton116
-        '
         Me.SimpleButton116.Location = New System.Drawing.Point(388, 162)
         Me.SimpleButton116.Name = "SimpleButton116"
         Me.SimpleButton116.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton117
-        '
         Me.SimpleButton117.Location = New System.Drawing.Point(514, 162)
         Me.SimpleButton117.Name = "SimpleButton117"
         Me.SimpleButton117.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton118
-        '
         Me.SimpleButton118.Location = New System.Drawing.Point(640, 162)
         Me.SimpleButton118.Name = "SimpleButton118"
         Me.SimpleButton118.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton119
-        '
         Me.SimpleButton119.Location = New System.Drawing.Point(10, 238)
         Me.SimpleButton119.Name = "SimpleButton119"
         Me.SimpleButton119.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton120
-        '
         Me.SimpleButton120.Location = New System.Drawing.Point(136, 238)
         Me.SimpleButton120.Name = "SimpleButton120"
         Me.SimpleButton120.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton251
-        '
         Me.SimpleButton251.Location = New System.Drawing.Point(262, 238)
         Me.SimpleButton251.Name = "SimpleButton251"
         Me.SimpleButton251.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton252
-        '
         Me.SimpleButton252.Location = New System.Drawing.Point(388, 238)
         Me.SimpleButton252.Name = "SimpleButton252"
         Me.SimpleButton252.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton253
-        '
         Me.SimpleButton253.Location = New System.Drawing.Point(514, 238)
         Me.SimpleButton253.Name = "SimpleButton253"
         Me.SimpleButton253.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton254
-        '
         Me.SimpleButton254.Location = New System.Drawing.Point(640, 238)
         Me.SimpleButton254.Name = "SimpleButton254"
         Me.SimpleButton254.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton255
-        '
         Me.SimpleButton255.Location = New System.Drawing.Point(10, 314)
         Me.SimpleButton255.Name = "SimpleButton255"
         Me.SimpleButton255.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton256
-        '
         Me.SimpleButton256.Location = New System.Drawing.Point(136, 314)
         Me.SimpleButton256.Name = "SimpleButton256"
         Me.SimpleButton256.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton257
-        '
         Me.SimpleButton257.Location = New System.Drawing.Point(262, 314)
         Me.SimpleButton257.Name = "SimpleButton257"
         Me.SimpleButton257.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton258
-        '
         Me.SimpleButton258.Location = New System.Drawing.Point(388, 314)
         Me.SimpleButton258.Name = "SimpleButton258"
         Me.SimpleButton258.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton259
-        '
         Me.SimpleButton259.Location = New System.Drawing.Point(514, 314)
         Me.SimpleButton259.Name = "SimpleButton259"
         Me.SimpleButton259.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton260
-        '
         Me.SimpleButton260.Location = New System.Drawing.Point(640, 314)
         Me.SimpleButton260.Name = "SimpleButton260"
         Me.SimpleButton260.Size = New System.Drawing.Size(120, 70)
@@ -2079,183 +1539,93 @@ Partial Class FrmShortCut
         Me.XtraTabPage7.Controls.Add(Me.SimpleButton270)
         Me.XtraTabPage7.Name = "XtraTabPage7"
         Me.XtraTabPage7.Text = "الصفحة رقم 7"
-        '
-        'SimpleButton121
-        '
         Me.SimpleButton121.Location = New System.Drawing.Point(10, 10)
         Me.SimpleButton121.Name = "SimpleButton121"
         Me.SimpleButton121.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton122
-        '
         Me.SimpleButton122.Location = New System.Drawing.Point(136, 10)
         Me.SimpleButton122.Name = "SimpleButton122"
         Me.SimpleButton122.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton123
-        '
         Me.SimpleButton123.Location = New System.Drawing.Point(262, 10)
         Me.SimpleButton123.Name = "SimpleButton123"
         Me.SimpleButton123.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton124
-        '
         Me.SimpleButton124.Location = New System.Drawing.Point(388, 10)
         Me.SimpleButton124.Name = "SimpleButton124"
         Me.SimpleButton124.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton125
-        '
         Me.SimpleButton125.Location = New System.Drawing.Point(514, 10)
         Me.SimpleButton125.Name = "SimpleButton125"
         Me.SimpleButton125.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton126
-        '
         Me.SimpleButton126.Location = New System.Drawing.Point(640, 10)
         Me.SimpleButton126.Name = "SimpleButton126"
         Me.SimpleButton126.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton127
-        '
         Me.SimpleButton127.Location = New System.Drawing.Point(10, 86)
         Me.SimpleButton127.Name = "SimpleButton127"
         Me.SimpleButton127.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton128
-        '
         Me.SimpleButton128.Location = New System.Drawing.Point(136, 86)
         Me.SimpleButton128.Name = "SimpleButton128"
         Me.SimpleButton128.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton129
-        '
         Me.SimpleButton129.Location = New System.Drawing.Point(262, 86)
         Me.SimpleButton129.Name = "SimpleButton129"
         Me.SimpleButton129.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton130
-        '
         Me.SimpleButton130.Location = New System.Drawing.Point(388, 86)
         Me.SimpleButton130.Name = "SimpleButton130"
         Me.SimpleButton130.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton131
-        '
         Me.SimpleButton131.Location = New System.Drawing.Point(514, 86)
         Me.SimpleButton131.Name = "SimpleButton131"
         Me.SimpleButton131.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton132
-        '
         Me.SimpleButton132.Location = New System.Drawing.Point(640, 86)
         Me.SimpleButton132.Name = "SimpleButton132"
         Me.SimpleButton132.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton133
-        '
         Me.SimpleButton133.Location = New System.Drawing.Point(10, 162)
         Me.SimpleButton133.Name = "SimpleButton133"
         Me.SimpleButton133.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton134
-        '
         Me.SimpleButton134.Location = New System.Drawing.Point(136, 162)
         Me.SimpleButton134.Name = "SimpleButton134"
         Me.SimpleButton134.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton135
-        '
         Me.SimpleButton135.Location = New System.Drawing.Point(262, 162)
         Me.SimpleButton135.Name = "SimpleButton135"
         Me.SimpleButton135.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton136
-        '
         Me.SimpleButton136.Location = New System.Drawing.Point(388, 162)
         Me.SimpleButton136.Name = "SimpleButton136"
         Me.SimpleButton136.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton137
-        '
         Me.SimpleButton137.Location = New System.Drawing.Point(514, 162)
         Me.SimpleButton137.Name = "SimpleButton137"
         Me.SimpleButton137.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton138
-        '
         Me.SimpleButton138.Location = New System.Drawing.Point(640, 162)
         Me.SimpleButton138.Name = "SimpleButton138"
         Me.SimpleButton138.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton139
-        '
         Me.SimpleButton139.Location = New System.Drawing.Point(10, 238)
         Me.SimpleButton139.Name = "SimpleButton139"
         Me.SimpleButton139.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton140
-        '
         Me.SimpleButton140.Location = New System.Drawing.Point(136, 238)
         Me.SimpleButton140.Name = "SimpleButton140"
         Me.SimpleButton140.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton261
-        '
         Me.SimpleButton261.Location = New System.Drawing.Point(262, 238)
         Me.SimpleButton261.Name = "SimpleButton261"
         Me.SimpleButton261.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton262
-        '
         Me.SimpleButton262.Location = New System.Drawing.Point(388, 238)
         Me.SimpleButton262.Name = "SimpleButton262"
         Me.SimpleButton262.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton263
-        '
         Me.SimpleButton263.Location = New System.Drawing.Point(514, 238)
         Me.SimpleButton263.Name = "SimpleButton263"
         Me.SimpleButton263.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton264
-        '
         Me.SimpleButton264.Location = New System.Drawing.Point(640, 238)
         Me.SimpleButton264.Name = "SimpleButton264"
         Me.SimpleButton264.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton265
-        '
         Me.SimpleButton265.Location = New System.Drawing.Point(10, 314)
         Me.SimpleButton265.Name = "SimpleButton265"
         Me.SimpleButton265.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton266
-        '
         Me.SimpleButton266.Location = New System.Drawing.Point(136, 314)
         Me.SimpleButton266.Name = "SimpleButton266"
         Me.SimpleButton266.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton267
-        '
         Me.SimpleButton267.Location = New System.Drawing.Point(262, 314)
         Me.SimpleButton267.Name = "SimpleButton267"
         Me.SimpleButton267.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton268
-        '
         Me.SimpleButton268.Location = New System.Drawing.Point(388, 314)
         Me.SimpleButton268.Name = "SimpleButton268"
         Me.SimpleButton268.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton269
-        '
         Me.SimpleButton269.Location = New System.Drawing.Point(514, 314)
         Me.SimpleButton269.Name = "SimpleButton269"
         Me.SimpleButton269.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton270
-        '
         Me.SimpleButton270.Location = New System.Drawing.Point(640, 314)
         Me.SimpleButton270.Name = "SimpleButton270"
         Me.SimpleButton270.Size = New System.Drawing.Size(120, 70)
@@ -2294,183 +1664,93 @@ Partial Class FrmShortCut
         Me.XtraTabPage8.Controls.Add(Me.SimpleButton280)
         Me.XtraTabPage8.Name = "XtraTabPage8"
         Me.XtraTabPage8.Text = "الصفحة رقم 8"
-        '
-        'SimpleButton141
-        '
         Me.SimpleButton141.Location = New System.Drawing.Point(10, 10)
         Me.SimpleButton141.Name = "SimpleButton141"
         Me.SimpleButton141.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton142
-        '
         Me.SimpleButton142.Location = New System.Drawing.Point(136, 10)
         Me.SimpleButton142.Name = "SimpleButton142"
         Me.SimpleButton142.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton143
-        '
         Me.SimpleButton143.Location = New System.Drawing.Point(262, 10)
         Me.SimpleButton143.Name = "SimpleButton143"
         Me.SimpleButton143.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton144
-        '
         Me.SimpleButton144.Location = New System.Drawing.Point(388, 10)
         Me.SimpleButton144.Name = "SimpleButton144"
         Me.SimpleButton144.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton145
-        '
         Me.SimpleButton145.Location = New System.Drawing.Point(514, 10)
         Me.SimpleButton145.Name = "SimpleButton145"
         Me.SimpleButton145.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton146
-        '
         Me.SimpleButton146.Location = New System.Drawing.Point(640, 10)
         Me.SimpleButton146.Name = "SimpleButton146"
         Me.SimpleButton146.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton147
-        '
         Me.SimpleButton147.Location = New System.Drawing.Point(10, 86)
         Me.SimpleButton147.Name = "SimpleButton147"
         Me.SimpleButton147.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton148
-        '
         Me.SimpleButton148.Location = New System.Drawing.Point(136, 86)
         Me.SimpleButton148.Name = "SimpleButton148"
         Me.SimpleButton148.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton149
-        '
         Me.SimpleButton149.Location = New System.Drawing.Point(262, 86)
         Me.SimpleButton149.Name = "SimpleButton149"
         Me.SimpleButton149.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton150
-        '
         Me.SimpleButton150.Location = New System.Drawing.Point(388, 86)
         Me.SimpleButton150.Name = "SimpleButton150"
         Me.SimpleButton150.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton151
-        '
         Me.SimpleButton151.Location = New System.Drawing.Point(514, 86)
         Me.SimpleButton151.Name = "SimpleButton151"
         Me.SimpleButton151.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton152
-        '
         Me.SimpleButton152.Location = New System.Drawing.Point(640, 86)
         Me.SimpleButton152.Name = "SimpleButton152"
         Me.SimpleButton152.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton153
-        '
         Me.SimpleButton153.Location = New System.Drawing.Point(10, 162)
         Me.SimpleButton153.Name = "SimpleButton153"
         Me.SimpleButton153.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton154
-        '
         Me.SimpleButton154.Location = New System.Drawing.Point(136, 162)
         Me.SimpleButton154.Name = "SimpleButton154"
         Me.SimpleButton154.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton155
-        '
         Me.SimpleButton155.Location = New System.Drawing.Point(262, 162)
         Me.SimpleButton155.Name = "SimpleButton155"
         Me.SimpleButton155.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton156
-        '
         Me.SimpleButton156.Location = New System.Drawing.Point(388, 162)
         Me.SimpleButton156.Name = "SimpleButton156"
         Me.SimpleButton156.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton157
-        '
         Me.SimpleButton157.Location = New System.Drawing.Point(514, 162)
         Me.SimpleButton157.Name = "SimpleButton157"
         Me.SimpleButton157.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton158
-        '
         Me.SimpleButton158.Location = New System.Drawing.Point(640, 162)
         Me.SimpleButton158.Name = "SimpleButton158"
         Me.SimpleButton158.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton159
-        '
         Me.SimpleButton159.Location = New System.Drawing.Point(10, 238)
         Me.SimpleButton159.Name = "SimpleButton159"
         Me.SimpleButton159.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton160
-        '
         Me.SimpleButton160.Location = New System.Drawing.Point(136, 238)
         Me.SimpleButton160.Name = "SimpleButton160"
         Me.SimpleButton160.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton271
-        '
         Me.SimpleButton271.Location = New System.Drawing.Point(262, 238)
         Me.SimpleButton271.Name = "SimpleButton271"
         Me.SimpleButton271.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton272
-        '
         Me.SimpleButton272.Location = New System.Drawing.Point(388, 238)
         Me.SimpleButton272.Name = "SimpleButton272"
         Me.SimpleButton272.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton273
-        '
         Me.SimpleButton273.Location = New System.Drawing.Point(514, 238)
         Me.SimpleButton273.Name = "SimpleButton273"
         Me.SimpleButton273.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton274
-        '
         Me.SimpleButton274.Location = New System.Drawing.Point(640, 238)
         Me.SimpleButton274.Name = "SimpleButton274"
         Me.SimpleButton274.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton275
-        '
         Me.SimpleButton275.Location = New System.Drawing.Point(10, 314)
         Me.SimpleButton275.Name = "SimpleButton275"
         Me.SimpleButton275.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton276
-        '
         Me.SimpleButton276.Location = New System.Drawing.Point(136, 314)
         Me.SimpleButton276.Name = "SimpleButton276"
         Me.SimpleButton276.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton277
-        '
         Me.SimpleButton277.Location = New System.Drawing.Point(262, 314)
         Me.SimpleButton277.Name = "SimpleButton277"
         Me.SimpleButton277.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton278
-        '
         Me.SimpleButton278.Location = New System.Drawing.Point(388, 314)
         Me.SimpleButton278.Name = "SimpleButton278"
         Me.SimpleButton278.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton279
-        '
         Me.SimpleButton279.Location = New System.Drawing.Point(514, 314)
         Me.SimpleButton279.Name = "SimpleButton279"
         Me.SimpleButton279.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton280
-        '
         Me.SimpleButton280.Location = New System.Drawing.Point(640, 314)
         Me.SimpleButton280.Name = "SimpleButton280"
         Me.SimpleButton280.Size = New System.Drawing.Size(120, 70)
@@ -2509,183 +1789,93 @@ Partial Class FrmShortCut
         Me.XtraTabPage9.Controls.Add(Me.SimpleButton290)
         Me.XtraTabPage9.Name = "XtraTabPage9"
         Me.XtraTabPage9.Text = "الصفحة رقم 9"
-        '
-        'SimpleButton161
-        '
         Me.SimpleButton161.Location = New System.Drawing.Point(10, 10)
         Me.SimpleButton161.Name = "SimpleButton161"
         Me.SimpleButton161.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton162
-        '
         Me.SimpleButton162.Location = New System.Drawing.Point(136, 10)
         Me.SimpleButton162.Name = "SimpleButton162"
         Me.SimpleButton162.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton163
-        '
         Me.SimpleButton163.Location = New System.Drawing.Point(262, 10)
         Me.SimpleButton163.Name = "SimpleButton163"
         Me.SimpleButton163.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton164
-        '
         Me.SimpleButton164.Location = New System.Drawing.Point(388, 10)
         Me.SimpleButton164.Name = "SimpleButton164"
         Me.SimpleButton164.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton165
-        '
         Me.SimpleButton165.Location = New System.Drawing.Point(514, 10)
         Me.SimpleButton165.Name = "SimpleButton165"
         Me.SimpleButton165.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton166
-        '
         Me.SimpleButton166.Location = New System.Drawing.Point(640, 10)
         Me.SimpleButton166.Name = "SimpleButton166"
         Me.SimpleButton166.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton167
-        '
         Me.SimpleButton167.Location = New System.Drawing.Point(10, 86)
         Me.SimpleButton167.Name = "SimpleButton167"
         Me.SimpleButton167.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton168
-        '
         Me.SimpleButton168.Location = New System.Drawing.Point(136, 86)
         Me.SimpleButton168.Name = "SimpleButton168"
         Me.SimpleButton168.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton169
-        '
         Me.SimpleButton169.Location = New System.Drawing.Point(262, 86)
         Me.SimpleButton169.Name = "SimpleButton169"
         Me.SimpleButton169.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton170
-        '
         Me.SimpleButton170.Location = New System.Drawing.Point(388, 86)
         Me.SimpleButton170.Name = "SimpleButton170"
         Me.SimpleButton170.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton171
-        '
         Me.SimpleButton171.Location = New System.Drawing.Point(514, 86)
         Me.SimpleButton171.Name = "SimpleButton171"
         Me.SimpleButton171.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton172
-        '
         Me.SimpleButton172.Location = New System.Drawing.Point(640, 86)
         Me.SimpleButton172.Name = "SimpleButton172"
         Me.SimpleButton172.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton173
-        '
         Me.SimpleButton173.Location = New System.Drawing.Point(10, 162)
         Me.SimpleButton173.Name = "SimpleButton173"
         Me.SimpleButton173.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton174
-        '
         Me.SimpleButton174.Location = New System.Drawing.Point(136, 162)
         Me.SimpleButton174.Name = "SimpleButton174"
         Me.SimpleButton174.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton175
-        '
         Me.SimpleButton175.Location = New System.Drawing.Point(262, 162)
         Me.SimpleButton175.Name = "SimpleButton175"
         Me.SimpleButton175.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton176
-        '
         Me.SimpleButton176.Location = New System.Drawing.Point(388, 162)
         Me.SimpleButton176.Name = "SimpleButton176"
         Me.SimpleButton176.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton177
-        '
         Me.SimpleButton177.Location = New System.Drawing.Point(514, 162)
         Me.SimpleButton177.Name = "SimpleButton177"
         Me.SimpleButton177.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton178
-        '
         Me.SimpleButton178.Location = New System.Drawing.Point(640, 162)
         Me.SimpleButton178.Name = "SimpleButton178"
         Me.SimpleButton178.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton179
-        '
         Me.SimpleButton179.Location = New System.Drawing.Point(10, 238)
         Me.SimpleButton179.Name = "SimpleButton179"
         Me.SimpleButton179.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton180
-        '
         Me.SimpleButton180.Location = New System.Drawing.Point(136, 238)
         Me.SimpleButton180.Name = "SimpleButton180"
         Me.SimpleButton180.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton281
-        '
         Me.SimpleButton281.Location = New System.Drawing.Point(262, 238)
         Me.SimpleButton281.Name = "SimpleButton281"
         Me.SimpleButton281.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton282
-        '
         Me.SimpleButton282.Location = New System.Drawing.Point(388, 238)
         Me.SimpleButton282.Name = "SimpleButton282"
         Me.SimpleButton282.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton283
-        '
         Me.SimpleButton283.Location = New System.Drawing.Point(514, 238)
         Me.SimpleButton283.Name = "SimpleButton283"
         Me.SimpleButton283.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton284
-        '
         Me.SimpleButton284.Location = New System.Drawing.Point(640, 238)
         Me.SimpleButton284.Name = "SimpleButton284"
         Me.SimpleButton284.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton285
-        '
         Me.SimpleButton285.Location = New System.Drawing.Point(10, 314)
         Me.SimpleButton285.Name = "SimpleButton285"
         Me.SimpleButton285.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton286
-        '
         Me.SimpleButton286.Location = New System.Drawing.Point(136, 314)
         Me.SimpleButton286.Name = "SimpleButton286"
         Me.SimpleButton286.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton287
-        '
         Me.SimpleButton287.Location = New System.Drawing.Point(262, 314)
         Me.SimpleButton287.Name = "SimpleButton287"
         Me.SimpleButton287.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton288
-        '
         Me.SimpleButton288.Location = New System.Drawing.Point(388, 314)
         Me.SimpleButton288.Name = "SimpleButton288"
         Me.SimpleButton288.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton289
-        '
         Me.SimpleButton289.Location = New System.Drawing.Point(514, 314)
         Me.SimpleButton289.Name = "SimpleButton289"
         Me.SimpleButton289.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton290
-        '
         Me.SimpleButton290.Location = New System.Drawing.Point(640, 314)
         Me.SimpleButton290.Name = "SimpleButton290"
         Me.SimpleButton290.Size = New System.Drawing.Size(120, 70)
@@ -2724,183 +1914,93 @@ Partial Class FrmShortCut
         Me.XtraTabPage10.Controls.Add(Me.SimpleButton300)
         Me.XtraTabPage10.Name = "XtraTabPage10"
         Me.XtraTabPage10.Text = "الصفحة رقم 10"
-        '
-        'SimpleButton181
-        '
         Me.SimpleButton181.Location = New System.Drawing.Point(10, 10)
         Me.SimpleButton181.Name = "SimpleButton181"
         Me.SimpleButton181.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton182
-        '
         Me.SimpleButton182.Location = New System.Drawing.Point(136, 10)
         Me.SimpleButton182.Name = "SimpleButton182"
         Me.SimpleButton182.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton183
-        '
         Me.SimpleButton183.Location = New System.Drawing.Point(262, 10)
         Me.SimpleButton183.Name = "SimpleButton183"
         Me.SimpleButton183.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton184
-        '
         Me.SimpleButton184.Location = New System.Drawing.Point(388, 10)
         Me.SimpleButton184.Name = "SimpleButton184"
         Me.SimpleButton184.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton185
-        '
         Me.SimpleButton185.Location = New System.Drawing.Point(514, 10)
         Me.SimpleButton185.Name = "SimpleButton185"
         Me.SimpleButton185.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton186
-        '
         Me.SimpleButton186.Location = New System.Drawing.Point(640, 10)
         Me.SimpleButton186.Name = "SimpleButton186"
         Me.SimpleButton186.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton187
-        '
         Me.SimpleButton187.Location = New System.Drawing.Point(10, 86)
         Me.SimpleButton187.Name = "SimpleButton187"
         Me.SimpleButton187.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton188
-        '
         Me.SimpleButton188.Location = New System.Drawing.Point(136, 86)
         Me.SimpleButton188.Name = "SimpleButton188"
         Me.SimpleButton188.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton189
-        '
         Me.SimpleButton189.Location = New System.Drawing.Point(262, 86)
         Me.SimpleButton189.Name = "SimpleButton189"
         Me.SimpleButton189.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton190
-        '
         Me.SimpleButton190.Location = New System.Drawing.Point(388, 86)
         Me.SimpleButton190.Name = "SimpleButton190"
         Me.SimpleButton190.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton191
-        '
         Me.SimpleButton191.Location = New System.Drawing.Point(514, 86)
         Me.SimpleButton191.Name = "SimpleButton191"
         Me.SimpleButton191.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton192
-        '
         Me.SimpleButton192.Location = New System.Drawing.Point(640, 86)
         Me.SimpleButton192.Name = "SimpleButton192"
         Me.SimpleButton192.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton193
-        '
         Me.SimpleButton193.Location = New System.Drawing.Point(10, 162)
         Me.SimpleButton193.Name = "SimpleButton193"
         Me.SimpleButton193.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton194
-        '
         Me.SimpleButton194.Location = New System.Drawing.Point(136, 162)
         Me.SimpleButton194.Name = "SimpleButton194"
         Me.SimpleButton194.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton195
-        '
         Me.SimpleButton195.Location = New System.Drawing.Point(262, 162)
         Me.SimpleButton195.Name = "SimpleButton195"
         Me.SimpleButton195.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton196
-        '
         Me.SimpleButton196.Location = New System.Drawing.Point(388, 162)
         Me.SimpleButton196.Name = "SimpleButton196"
         Me.SimpleButton196.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton197
-        '
         Me.SimpleButton197.Location = New System.Drawing.Point(514, 162)
         Me.SimpleButton197.Name = "SimpleButton197"
         Me.SimpleButton197.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton198
-        '
         Me.SimpleButton198.Location = New System.Drawing.Point(640, 162)
         Me.SimpleButton198.Name = "SimpleButton198"
         Me.SimpleButton198.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton199
-        '
         Me.SimpleButton199.Location = New System.Drawing.Point(10, 238)
         Me.SimpleButton199.Name = "SimpleButton199"
         Me.SimpleButton199.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton200
-        '
         Me.SimpleButton200.Location = New System.Drawing.Point(136, 238)
         Me.SimpleButton200.Name = "SimpleButton200"
         Me.SimpleButton200.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton291
-        '
         Me.SimpleButton291.Location = New System.Drawing.Point(262, 238)
         Me.SimpleButton291.Name = "SimpleButton291"
         Me.SimpleButton291.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton292
-        '
         Me.SimpleButton292.Location = New System.Drawing.Point(388, 238)
         Me.SimpleButton292.Name = "SimpleButton292"
         Me.SimpleButton292.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton293
-        '
         Me.SimpleButton293.Location = New System.Drawing.Point(514, 238)
         Me.SimpleButton293.Name = "SimpleButton293"
         Me.SimpleButton293.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton294
-        '
         Me.SimpleButton294.Location = New System.Drawing.Point(640, 238)
         Me.SimpleButton294.Name = "SimpleButton294"
         Me.SimpleButton294.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton295
-        '
         Me.SimpleButton295.Location = New System.Drawing.Point(10, 314)
         Me.SimpleButton295.Name = "SimpleButton295"
         Me.SimpleButton295.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton296
-        '
         Me.SimpleButton296.Location = New System.Drawing.Point(136, 314)
         Me.SimpleButton296.Name = "SimpleButton296"
         Me.SimpleButton296.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton297
-        '
         Me.SimpleButton297.Location = New System.Drawing.Point(262, 314)
         Me.SimpleButton297.Name = "SimpleButton297"
         Me.SimpleButton297.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton298
-        '
         Me.SimpleButton298.Location = New System.Drawing.Point(388, 314)
         Me.SimpleButton298.Name = "SimpleButton298"
         Me.SimpleButton298.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton299
-        '
         Me.SimpleButton299.Location = New System.Drawing.Point(514, 314)
         Me.SimpleButton299.Name = "SimpleButton299"
         Me.SimpleButton299.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton300
-        '
         Me.SimpleButton300.Location = New System.Drawing.Point(640, 314)
         Me.SimpleButton300.Name = "SimpleButton300"
         Me.SimpleButton300.Size = New System.Drawing.Size(120, 70)
@@ -2951,255 +2051,129 @@ Partial Class FrmShortCut
         Me.XtraTabPage11.Controls.Add(Me.SimpleButton342)
         Me.XtraTabPage11.Name = "XtraTabPage11"
         Me.XtraTabPage11.Text = "الصفحة رقم 11"
-        '
-        'SimpleButton301
-        '
         Me.SimpleButton301.Location = New System.Drawing.Point(10, 10)
         Me.SimpleButton301.Name = "SimpleButton301"
         Me.SimpleButton301.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton302
-        '
         Me.SimpleButton302.Location = New System.Drawing.Point(136, 10)
         Me.SimpleButton302.Name = "SimpleButton302"
         Me.SimpleButton302.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton303
-        '
         Me.SimpleButton303.Location = New System.Drawing.Point(262, 10)
         Me.SimpleButton303.Name = "SimpleButton303"
         Me.SimpleButton303.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton304
-        '
         Me.SimpleButton304.Location = New System.Drawing.Point(388, 10)
         Me.SimpleButton304.Name = "SimpleButton304"
         Me.SimpleButton304.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton305
-        '
         Me.SimpleButton305.Location = New System.Drawing.Point(514, 10)
         Me.SimpleButton305.Name = "SimpleButton305"
         Me.SimpleButton305.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton306
-        '
         Me.SimpleButton306.Location = New System.Drawing.Point(640, 10)
         Me.SimpleButton306.Name = "SimpleButton306"
         Me.SimpleButton306.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton307
-        '
         Me.SimpleButton307.Location = New System.Drawing.Point(10, 86)
         Me.SimpleButton307.Name = "SimpleButton307"
         Me.SimpleButton307.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton308
-        '
         Me.SimpleButton308.Location = New System.Drawing.Point(136, 86)
         Me.SimpleButton308.Name = "SimpleButton308"
         Me.SimpleButton308.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton309
-        '
         Me.SimpleButton309.Location = New System.Drawing.Point(262, 86)
         Me.SimpleButton309.Name = "SimpleButton309"
         Me.SimpleButton309.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton310
-        '
         Me.SimpleButton310.Location = New System.Drawing.Point(388, 86)
         Me.SimpleButton310.Name = "SimpleButton310"
         Me.SimpleButton310.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton311
-        '
         Me.SimpleButton311.Location = New System.Drawing.Point(514, 86)
         Me.SimpleButton311.Name = "SimpleButton311"
         Me.SimpleButton311.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton312
-        '
         Me.SimpleButton312.Location = New System.Drawing.Point(640, 86)
         Me.SimpleButton312.Name = "SimpleButton312"
         Me.SimpleButton312.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton313
-        '
         Me.SimpleButton313.Location = New System.Drawing.Point(10, 162)
         Me.SimpleButton313.Name = "SimpleButton313"
         Me.SimpleButton313.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton314
-        '
         Me.SimpleButton314.Location = New System.Drawing.Point(136, 162)
         Me.SimpleButton314.Name = "SimpleButton314"
         Me.SimpleButton314.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton315
-        '
         Me.SimpleButton315.Location = New System.Drawing.Point(262, 162)
         Me.SimpleButton315.Name = "SimpleButton315"
         Me.SimpleButton315.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton316
-        '
         Me.SimpleButton316.Location = New System.Drawing.Point(388, 162)
         Me.SimpleButton316.Name = "SimpleButton316"
         Me.SimpleButton316.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton317
-        '
         Me.SimpleButton317.Location = New System.Drawing.Point(514, 162)
         Me.SimpleButton317.Name = "SimpleButton317"
         Me.SimpleButton317.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton318
-        '
         Me.SimpleButton318.Location = New System.Drawing.Point(640, 162)
         Me.SimpleButton318.Name = "SimpleButton318"
         Me.SimpleButton318.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton319
-        '
         Me.SimpleButton319.Location = New System.Drawing.Point(10, 238)
         Me.SimpleButton319.Name = "SimpleButton319"
         Me.SimpleButton319.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton320
-        '
         Me.SimpleButton320.Location = New System.Drawing.Point(136, 238)
         Me.SimpleButton320.Name = "SimpleButton320"
         Me.SimpleButton320.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton321
-        '
         Me.SimpleButton321.Location = New System.Drawing.Point(262, 238)
         Me.SimpleButton321.Name = "SimpleButton321"
         Me.SimpleButton321.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton322
-        '
         Me.SimpleButton322.Location = New System.Drawing.Point(388, 238)
         Me.SimpleButton322.Name = "SimpleButton322"
         Me.SimpleButton322.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton323
-        '
         Me.SimpleButton323.Location = New System.Drawing.Point(514, 238)
         Me.SimpleButton323.Name = "SimpleButton323"
         Me.SimpleButton323.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton324
-        '
         Me.SimpleButton324.Location = New System.Drawing.Point(640, 238)
         Me.SimpleButton324.Name = "SimpleButton324"
         Me.SimpleButton324.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton325
-        '
         Me.SimpleButton325.Location = New System.Drawing.Point(10, 314)
         Me.SimpleButton325.Name = "SimpleButton325"
         Me.SimpleButton325.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton326
-        '
         Me.SimpleButton326.Location = New System.Drawing.Point(136, 314)
         Me.SimpleButton326.Name = "SimpleButton326"
         Me.SimpleButton326.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton327
-        '
         Me.SimpleButton327.Location = New System.Drawing.Point(262, 314)
         Me.SimpleButton327.Name = "SimpleButton327"
         Me.SimpleButton327.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton328
-        '
         Me.SimpleButton328.Location = New System.Drawing.Point(388, 314)
         Me.SimpleButton328.Name = "SimpleButton328"
         Me.SimpleButton328.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton329
-        '
         Me.SimpleButton329.Location = New System.Drawing.Point(514, 314)
         Me.SimpleButton329.Name = "SimpleButton329"
         Me.SimpleButton329.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton330
-        '
         Me.SimpleButton330.Location = New System.Drawing.Point(640, 314)
         Me.SimpleButton330.Name = "SimpleButton330"
         Me.SimpleButton330.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton331
-        '
         Me.SimpleButton331.Location = New System.Drawing.Point(10, 390)
         Me.SimpleButton331.Name = "SimpleButton331"
         Me.SimpleButton331.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton332
-        '
         Me.SimpleButton332.Location = New System.Drawing.Point(136, 390)
         Me.SimpleButton332.Name = "SimpleButton332"
         Me.SimpleButton332.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton333
-        '
         Me.SimpleButton333.Location = New System.Drawing.Point(262, 390)
         Me.SimpleButton333.Name = "SimpleButton333"
         Me.SimpleButton333.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton334
-        '
         Me.SimpleButton334.Location = New System.Drawing.Point(388, 390)
         Me.SimpleButton334.Name = "SimpleButton334"
         Me.SimpleButton334.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton335
-        '
         Me.SimpleButton335.Location = New System.Drawing.Point(514, 390)
         Me.SimpleButton335.Name = "SimpleButton335"
         Me.SimpleButton335.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton336
-        '
         Me.SimpleButton336.Location = New System.Drawing.Point(640, 390)
         Me.SimpleButton336.Name = "SimpleButton336"
         Me.SimpleButton336.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton337
-        '
         Me.SimpleButton337.Location = New System.Drawing.Point(10, 466)
         Me.SimpleButton337.Name = "SimpleButton337"
         Me.SimpleButton337.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton338
-        '
         Me.SimpleButton338.Location = New System.Drawing.Point(136, 466)
         Me.SimpleButton338.Name = "SimpleButton338"
         Me.SimpleButton338.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton339
-        '
         Me.SimpleButton339.Location = New System.Drawing.Point(262, 466)
         Me.SimpleButton339.Name = "SimpleButton339"
         Me.SimpleButton339.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton340
-        '
         Me.SimpleButton340.Location = New System.Drawing.Point(388, 466)
         Me.SimpleButton340.Name = "SimpleButton340"
         Me.SimpleButton340.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton341
-        '
         Me.SimpleButton341.Location = New System.Drawing.Point(514, 466)
         Me.SimpleButton341.Name = "SimpleButton341"
         Me.SimpleButton341.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton342
-        '
         Me.SimpleButton342.Location = New System.Drawing.Point(640, 466)
         Me.SimpleButton342.Name = "SimpleButton342"
         Me.SimpleButton342.Size = New System.Drawing.Size(120, 70)
@@ -3250,255 +2224,129 @@ Partial Class FrmShortCut
         Me.XtraTabPage12.Controls.Add(Me.SimpleButton384)
         Me.XtraTabPage12.Name = "XtraTabPage12"
         Me.XtraTabPage12.Text = "الصفحة رقم 12"
-        '
-        'SimpleButton343
-        '
         Me.SimpleButton343.Location = New System.Drawing.Point(10, 10)
         Me.SimpleButton343.Name = "SimpleButton343"
         Me.SimpleButton343.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton344
-        '
         Me.SimpleButton344.Location = New System.Drawing.Point(136, 10)
         Me.SimpleButton344.Name = "SimpleButton344"
         Me.SimpleButton344.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton345
-        '
         Me.SimpleButton345.Location = New System.Drawing.Point(262, 10)
         Me.SimpleButton345.Name = "SimpleButton345"
         Me.SimpleButton345.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton346
-        '
         Me.SimpleButton346.Location = New System.Drawing.Point(388, 10)
         Me.SimpleButton346.Name = "SimpleButton346"
         Me.SimpleButton346.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton347
-        '
         Me.SimpleButton347.Location = New System.Drawing.Point(514, 10)
         Me.SimpleButton347.Name = "SimpleButton347"
         Me.SimpleButton347.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton348
-        '
         Me.SimpleButton348.Location = New System.Drawing.Point(640, 10)
         Me.SimpleButton348.Name = "SimpleButton348"
         Me.SimpleButton348.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton349
-        '
         Me.SimpleButton349.Location = New System.Drawing.Point(10, 86)
         Me.SimpleButton349.Name = "SimpleButton349"
         Me.SimpleButton349.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton350
-        '
         Me.SimpleButton350.Location = New System.Drawing.Point(136, 86)
         Me.SimpleButton350.Name = "SimpleButton350"
         Me.SimpleButton350.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton351
-        '
         Me.SimpleButton351.Location = New System.Drawing.Point(262, 86)
         Me.SimpleButton351.Name = "SimpleButton351"
         Me.SimpleButton351.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton352
-        '
         Me.SimpleButton352.Location = New System.Drawing.Point(388, 86)
         Me.SimpleButton352.Name = "SimpleButton352"
         Me.SimpleButton352.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton353
-        '
         Me.SimpleButton353.Location = New System.Drawing.Point(514, 86)
         Me.SimpleButton353.Name = "SimpleButton353"
         Me.SimpleButton353.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton354
-        '
         Me.SimpleButton354.Location = New System.Drawing.Point(640, 86)
         Me.SimpleButton354.Name = "SimpleButton354"
         Me.SimpleButton354.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton355
-        '
         Me.SimpleButton355.Location = New System.Drawing.Point(10, 162)
         Me.SimpleButton355.Name = "SimpleButton355"
         Me.SimpleButton355.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton356
-        '
         Me.SimpleButton356.Location = New System.Drawing.Point(136, 162)
         Me.SimpleButton356.Name = "SimpleButton356"
         Me.SimpleButton356.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton357
-        '
         Me.SimpleButton357.Location = New System.Drawing.Point(262, 162)
         Me.SimpleButton357.Name = "SimpleButton357"
         Me.SimpleButton357.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton358
-        '
         Me.SimpleButton358.Location = New System.Drawing.Point(388, 162)
         Me.SimpleButton358.Name = "SimpleButton358"
         Me.SimpleButton358.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton359
-        '
         Me.SimpleButton359.Location = New System.Drawing.Point(514, 162)
         Me.SimpleButton359.Name = "SimpleButton359"
         Me.SimpleButton359.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton360
-        '
         Me.SimpleButton360.Location = New System.Drawing.Point(640, 162)
         Me.SimpleButton360.Name = "SimpleButton360"
         Me.SimpleButton360.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton361
-        '
         Me.SimpleButton361.Location = New System.Drawing.Point(10, 238)
         Me.SimpleButton361.Name = "SimpleButton361"
         Me.SimpleButton361.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton362
-        '
         Me.SimpleButton362.Location = New System.Drawing.Point(136, 238)
         Me.SimpleButton362.Name = "SimpleButton362"
         Me.SimpleButton362.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton363
-        '
         Me.SimpleButton363.Location = New System.Drawing.Point(262, 238)
         Me.SimpleButton363.Name = "SimpleButton363"
         Me.SimpleButton363.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton364
-        '
         Me.SimpleButton364.Location = New System.Drawing.Point(388, 238)
         Me.SimpleButton364.Name = "SimpleButton364"
         Me.SimpleButton364.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton365
-        '
         Me.SimpleButton365.Location = New System.Drawing.Point(514, 238)
         Me.SimpleButton365.Name = "SimpleButton365"
         Me.SimpleButton365.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton366
-        '
         Me.SimpleButton366.Location = New System.Drawing.Point(640, 238)
         Me.SimpleButton366.Name = "SimpleButton366"
         Me.SimpleButton366.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton367
-        '
         Me.SimpleButton367.Location = New System.Drawing.Point(10, 314)
         Me.SimpleButton367.Name = "SimpleButton367"
         Me.SimpleButton367.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton368
-        '
         Me.SimpleButton368.Location = New System.Drawing.Point(136, 314)
         Me.SimpleButton368.Name = "SimpleButton368"
         Me.SimpleButton368.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton369
-        '
         Me.SimpleButton369.Location = New System.Drawing.Point(262, 314)
         Me.SimpleButton369.Name = "SimpleButton369"
         Me.SimpleButton369.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton370
-        '
         Me.SimpleButton370.Location = New System.Drawing.Point(388, 314)
         Me.SimpleButton370.Name = "SimpleButton370"
         Me.SimpleButton370.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton371
-        '
         Me.SimpleButton371.Location = New System.Drawing.Point(514, 314)
         Me.SimpleButton371.Name = "SimpleButton371"
         Me.SimpleButton371.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton372
-        '
         Me.SimpleButton372.Location = New System.Drawing.Point(640, 314)
         Me.SimpleButton372.Name = "SimpleButton372"
         Me.SimpleButton372.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton373
-        '
         Me.SimpleButton373.Location = New System.Drawing.Point(10, 390)
         Me.SimpleButton373.Name = "SimpleButton373"
         Me.SimpleButton373.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton374
-        '
         Me.SimpleButton374.Location = New System.Drawing.Point(136, 390)
         Me.SimpleButton374.Name = "SimpleButton374"
         Me.SimpleButton374.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton375
-        '
         Me.SimpleButton375.Location = New System.Drawing.Point(262, 390)
         Me.SimpleButton375.Name = "SimpleButton375"
         Me.SimpleButton375.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton376
-        '
         Me.SimpleButton376.Location = New System.Drawing.Point(388, 390)
         Me.SimpleButton376.Name = "SimpleButton376"
         Me.SimpleButton376.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton377
-        '
         Me.SimpleButton377.Location = New System.Drawing.Point(514, 390)
         Me.SimpleButton377.Name = "SimpleButton377"
         Me.SimpleButton377.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton378
-        '
         Me.SimpleButton378.Location = New System.Drawing.Point(640, 390)
         Me.SimpleButton378.Name = "SimpleButton378"
         Me.SimpleButton378.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton379
-        '
         Me.SimpleButton379.Location = New System.Drawing.Point(10, 466)
         Me.SimpleButton379.Name = "SimpleButton379"
         Me.SimpleButton379.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton380
-        '
         Me.SimpleButton380.Location = New System.Drawing.Point(136, 466)
         Me.SimpleButton380.Name = "SimpleButton380"
         Me.SimpleButton380.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton381
-        '
         Me.SimpleButton381.Location = New System.Drawing.Point(262, 466)
         Me.SimpleButton381.Name = "SimpleButton381"
         Me.SimpleButton381.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton382
-        '
         Me.SimpleButton382.Location = New System.Drawing.Point(388, 466)
         Me.SimpleButton382.Name = "SimpleButton382"
         Me.SimpleButton382.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton383
-        '
         Me.SimpleButton383.Location = New System.Drawing.Point(514, 466)
         Me.SimpleButton383.Name = "SimpleButton383"
         Me.SimpleButton383.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton384
-        '
         Me.SimpleButton384.Location = New System.Drawing.Point(640, 466)
         Me.SimpleButton384.Name = "SimpleButton384"
         Me.SimpleButton384.Size = New System.Drawing.Size(120, 70)
@@ -3549,255 +2397,129 @@ Partial Class FrmShortCut
         Me.XtraTabPage13.Controls.Add(Me.SimpleButton426)
         Me.XtraTabPage13.Name = "XtraTabPage13"
         Me.XtraTabPage13.Text = "الصفحة رقم 13"
-        '
-        'SimpleButton385
-        '
         Me.SimpleButton385.Location = New System.Drawing.Point(10, 10)
         Me.SimpleButton385.Name = "SimpleButton385"
         Me.SimpleButton385.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton386
-        '
         Me.SimpleButton386.Location = New System.Drawing.Point(136, 10)
         Me.SimpleButton386.Name = "SimpleButton386"
         Me.SimpleButton386.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton387
-        '
         Me.SimpleButton387.Location = New System.Drawing.Point(262, 10)
         Me.SimpleButton387.Name = "SimpleButton387"
         Me.SimpleButton387.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton388
-        '
         Me.SimpleButton388.Location = New System.Drawing.Point(388, 10)
         Me.SimpleButton388.Name = "SimpleButton388"
         Me.SimpleButton388.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton389
-        '
         Me.SimpleButton389.Location = New System.Drawing.Point(514, 10)
         Me.SimpleButton389.Name = "SimpleButton389"
         Me.SimpleButton389.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton390
-        '
         Me.SimpleButton390.Location = New System.Drawing.Point(640, 10)
         Me.SimpleButton390.Name = "SimpleButton390"
         Me.SimpleButton390.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton391
-        '
         Me.SimpleButton391.Location = New System.Drawing.Point(10, 86)
         Me.SimpleButton391.Name = "SimpleButton391"
         Me.SimpleButton391.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton392
-        '
         Me.SimpleButton392.Location = New System.Drawing.Point(136, 86)
         Me.SimpleButton392.Name = "SimpleButton392"
         Me.SimpleButton392.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton393
-        '
         Me.SimpleButton393.Location = New System.Drawing.Point(262, 86)
         Me.SimpleButton393.Name = "SimpleButton393"
         Me.SimpleButton393.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton394
-        '
         Me.SimpleButton394.Location = New System.Drawing.Point(388, 86)
         Me.SimpleButton394.Name = "SimpleButton394"
         Me.SimpleButton394.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton395
-        '
         Me.SimpleButton395.Location = New System.Drawing.Point(514, 86)
         Me.SimpleButton395.Name = "SimpleButton395"
         Me.SimpleButton395.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton396
-        '
         Me.SimpleButton396.Location = New System.Drawing.Point(640, 86)
         Me.SimpleButton396.Name = "SimpleButton396"
         Me.SimpleButton396.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton397
-        '
         Me.SimpleButton397.Location = New System.Drawing.Point(10, 162)
         Me.SimpleButton397.Name = "SimpleButton397"
         Me.SimpleButton397.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton398
-        '
         Me.SimpleButton398.Location = New System.Drawing.Point(136, 162)
         Me.SimpleButton398.Name = "SimpleButton398"
         Me.SimpleButton398.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton399
-        '
         Me.SimpleButton399.Location = New System.Drawing.Point(262, 162)
         Me.SimpleButton399.Name = "SimpleButton399"
         Me.SimpleButton399.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton400
-        '
         Me.SimpleButton400.Location = New System.Drawing.Point(388, 162)
         Me.SimpleButton400.Name = "SimpleButton400"
         Me.SimpleButton400.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton401
-        '
         Me.SimpleButton401.Location = New System.Drawing.Point(514, 162)
         Me.SimpleButton401.Name = "SimpleButton401"
         Me.SimpleButton401.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton402
-        '
         Me.SimpleButton402.Location = New System.Drawing.Point(640, 162)
         Me.SimpleButton402.Name = "SimpleButton402"
         Me.SimpleButton402.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton403
-        '
         Me.SimpleButton403.Location = New System.Drawing.Point(10, 238)
         Me.SimpleButton403.Name = "SimpleButton403"
         Me.SimpleButton403.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton404
-        '
         Me.SimpleButton404.Location = New System.Drawing.Point(136, 238)
         Me.SimpleButton404.Name = "SimpleButton404"
         Me.SimpleButton404.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton405
-        '
         Me.SimpleButton405.Location = New System.Drawing.Point(262, 238)
         Me.SimpleButton405.Name = "SimpleButton405"
         Me.SimpleButton405.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton406
-        '
         Me.SimpleButton406.Location = New System.Drawing.Point(388, 238)
         Me.SimpleButton406.Name = "SimpleButton406"
         Me.SimpleButton406.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton407
-        '
         Me.SimpleButton407.Location = New System.Drawing.Point(514, 238)
         Me.SimpleButton407.Name = "SimpleButton407"
         Me.SimpleButton407.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton408
-        '
         Me.SimpleButton408.Location = New System.Drawing.Point(640, 238)
         Me.SimpleButton408.Name = "SimpleButton408"
         Me.SimpleButton408.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton409
-        '
         Me.SimpleButton409.Location = New System.Drawing.Point(10, 314)
         Me.SimpleButton409.Name = "SimpleButton409"
         Me.SimpleButton409.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton410
-        '
         Me.SimpleButton410.Location = New System.Drawing.Point(136, 314)
         Me.SimpleButton410.Name = "SimpleButton410"
         Me.SimpleButton410.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton411
-        '
         Me.SimpleButton411.Location = New System.Drawing.Point(262, 314)
         Me.SimpleButton411.Name = "SimpleButton411"
         Me.SimpleButton411.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton412
-        '
         Me.SimpleButton412.Location = New System.Drawing.Point(388, 314)
         Me.SimpleButton412.Name = "SimpleButton412"
         Me.SimpleButton412.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton413
-        '
         Me.SimpleButton413.Location = New System.Drawing.Point(514, 314)
         Me.SimpleButton413.Name = "SimpleButton413"
         Me.SimpleButton413.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton414
-        '
         Me.SimpleButton414.Location = New System.Drawing.Point(640, 314)
         Me.SimpleButton414.Name = "SimpleButton414"
         Me.SimpleButton414.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton415
-        '
         Me.SimpleButton415.Location = New System.Drawing.Point(10, 390)
         Me.SimpleButton415.Name = "SimpleButton415"
         Me.SimpleButton415.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton416
-        '
         Me.SimpleButton416.Location = New System.Drawing.Point(136, 390)
         Me.SimpleButton416.Name = "SimpleButton416"
         Me.SimpleButton416.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton417
-        '
         Me.SimpleButton417.Location = New System.Drawing.Point(262, 390)
         Me.SimpleButton417.Name = "SimpleButton417"
         Me.SimpleButton417.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton418
-        '
         Me.SimpleButton418.Location = New System.Drawing.Point(388, 390)
         Me.SimpleButton418.Name = "SimpleButton418"
         Me.SimpleButton418.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton419
-        '
         Me.SimpleButton419.Location = New System.Drawing.Point(514, 390)
         Me.SimpleButton419.Name = "SimpleButton419"
         Me.SimpleButton419.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton420
-        '
         Me.SimpleButton420.Location = New System.Drawing.Point(640, 390)
         Me.SimpleButton420.Name = "SimpleButton420"
         Me.SimpleButton420.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton421
-        '
         Me.SimpleButton421.Location = New System.Drawing.Point(10, 466)
         Me.SimpleButton421.Name = "SimpleButton421"
         Me.SimpleButton421.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton422
-        '
         Me.SimpleButton422.Location = New System.Drawing.Point(136, 466)
         Me.SimpleButton422.Name = "SimpleButton422"
         Me.SimpleButton422.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton423
-        '
         Me.SimpleButton423.Location = New System.Drawing.Point(262, 466)
         Me.SimpleButton423.Name = "SimpleButton423"
         Me.SimpleButton423.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton424
-        '
         Me.SimpleButton424.Location = New System.Drawing.Point(388, 466)
         Me.SimpleButton424.Name = "SimpleButton424"
         Me.SimpleButton424.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton425
-        '
         Me.SimpleButton425.Location = New System.Drawing.Point(514, 466)
         Me.SimpleButton425.Name = "SimpleButton425"
         Me.SimpleButton425.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton426
-        '
         Me.SimpleButton426.Location = New System.Drawing.Point(640, 466)
         Me.SimpleButton426.Name = "SimpleButton426"
         Me.SimpleButton426.Size = New System.Drawing.Size(120, 70)
@@ -3848,255 +2570,129 @@ Partial Class FrmShortCut
         Me.XtraTabPage14.Controls.Add(Me.SimpleButton468)
         Me.XtraTabPage14.Name = "XtraTabPage14"
         Me.XtraTabPage14.Text = "الصفحة رقم 14"
-        '
-        'SimpleButton427
-        '
         Me.SimpleButton427.Location = New System.Drawing.Point(10, 10)
         Me.SimpleButton427.Name = "SimpleButton427"
         Me.SimpleButton427.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton428
-        '
         Me.SimpleButton428.Location = New System.Drawing.Point(136, 10)
         Me.SimpleButton428.Name = "SimpleButton428"
         Me.SimpleButton428.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton429
-        '
         Me.SimpleButton429.Location = New System.Drawing.Point(262, 10)
         Me.SimpleButton429.Name = "SimpleButton429"
         Me.SimpleButton429.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton430
-        '
         Me.SimpleButton430.Location = New System.Drawing.Point(388, 10)
         Me.SimpleButton430.Name = "SimpleButton430"
         Me.SimpleButton430.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton431
-        '
         Me.SimpleButton431.Location = New System.Drawing.Point(514, 10)
         Me.SimpleButton431.Name = "SimpleButton431"
         Me.SimpleButton431.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton432
-        '
         Me.SimpleButton432.Location = New System.Drawing.Point(640, 10)
         Me.SimpleButton432.Name = "SimpleButton432"
         Me.SimpleButton432.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton433
-        '
         Me.SimpleButton433.Location = New System.Drawing.Point(10, 86)
         Me.SimpleButton433.Name = "SimpleButton433"
         Me.SimpleButton433.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton434
-        '
         Me.SimpleButton434.Location = New System.Drawing.Point(136, 86)
         Me.SimpleButton434.Name = "SimpleButton434"
         Me.SimpleButton434.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton435
-        '
         Me.SimpleButton435.Location = New System.Drawing.Point(262, 86)
         Me.SimpleButton435.Name = "SimpleButton435"
         Me.SimpleButton435.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton436
-        '
         Me.SimpleButton436.Location = New System.Drawing.Point(388, 86)
         Me.SimpleButton436.Name = "SimpleButton436"
         Me.SimpleButton436.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton437
-        '
         Me.SimpleButton437.Location = New System.Drawing.Point(514, 86)
         Me.SimpleButton437.Name = "SimpleButton437"
         Me.SimpleButton437.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton438
-        '
         Me.SimpleButton438.Location = New System.Drawing.Point(640, 86)
         Me.SimpleButton438.Name = "SimpleButton438"
         Me.SimpleButton438.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton439
-        '
         Me.SimpleButton439.Location = New System.Drawing.Point(10, 162)
         Me.SimpleButton439.Name = "SimpleButton439"
         Me.SimpleButton439.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton440
-        '
         Me.SimpleButton440.Location = New System.Drawing.Point(136, 162)
         Me.SimpleButton440.Name = "SimpleButton440"
         Me.SimpleButton440.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton441
-        '
         Me.SimpleButton441.Location = New System.Drawing.Point(262, 162)
         Me.SimpleButton441.Name = "SimpleButton441"
         Me.SimpleButton441.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton442
-        '
         Me.SimpleButton442.Location = New System.Drawing.Point(388, 162)
         Me.SimpleButton442.Name = "SimpleButton442"
         Me.SimpleButton442.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton443
-        '
         Me.SimpleButton443.Location = New System.Drawing.Point(514, 162)
         Me.SimpleButton443.Name = "SimpleButton443"
         Me.SimpleButton443.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton444
-        '
         Me.SimpleButton444.Location = New System.Drawing.Point(640, 162)
         Me.SimpleButton444.Name = "SimpleButton444"
         Me.SimpleButton444.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton445
-        '
         Me.SimpleButton445.Location = New System.Drawing.Point(10, 238)
         Me.SimpleButton445.Name = "SimpleButton445"
         Me.SimpleButton445.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton446
-        '
         Me.SimpleButton446.Location = New System.Drawing.Point(136, 238)
         Me.SimpleButton446.Name = "SimpleButton446"
         Me.SimpleButton446.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton447
-        '
         Me.SimpleButton447.Location = New System.Drawing.Point(262, 238)
         Me.SimpleButton447.Name = "SimpleButton447"
         Me.SimpleButton447.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton448
-        '
         Me.SimpleButton448.Location = New System.Drawing.Point(388, 238)
         Me.SimpleButton448.Name = "SimpleButton448"
         Me.SimpleButton448.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton449
-        '
         Me.SimpleButton449.Location = New System.Drawing.Point(514, 238)
         Me.SimpleButton449.Name = "SimpleButton449"
         Me.SimpleButton449.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton450
-        '
         Me.SimpleButton450.Location = New System.Drawing.Point(640, 238)
         Me.SimpleButton450.Name = "SimpleButton450"
         Me.SimpleButton450.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton451
-        '
         Me.SimpleButton451.Location = New System.Drawing.Point(10, 314)
         Me.SimpleButton451.Name = "SimpleButton451"
         Me.SimpleButton451.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton452
-        '
         Me.SimpleButton452.Location = New System.Drawing.Point(136, 314)
         Me.SimpleButton452.Name = "SimpleButton452"
         Me.SimpleButton452.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton453
-        '
         Me.SimpleButton453.Location = New System.Drawing.Point(262, 314)
         Me.SimpleButton453.Name = "SimpleButton453"
         Me.SimpleButton453.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton454
-        '
         Me.SimpleButton454.Location = New System.Drawing.Point(388, 314)
         Me.SimpleButton454.Name = "SimpleButton454"
         Me.SimpleButton454.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton455
-        '
         Me.SimpleButton455.Location = New System.Drawing.Point(514, 314)
         Me.SimpleButton455.Name = "SimpleButton455"
         Me.SimpleButton455.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton456
-        '
         Me.SimpleButton456.Location = New System.Drawing.Point(640, 314)
         Me.SimpleButton456.Name = "SimpleButton456"
         Me.SimpleButton456.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton457
-        '
         Me.SimpleButton457.Location = New System.Drawing.Point(10, 390)
         Me.SimpleButton457.Name = "SimpleButton457"
         Me.SimpleButton457.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton458
-        '
         Me.SimpleButton458.Location = New System.Drawing.Point(136, 390)
         Me.SimpleButton458.Name = "SimpleButton458"
         Me.SimpleButton458.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton459
-        '
         Me.SimpleButton459.Location = New System.Drawing.Point(262, 390)
         Me.SimpleButton459.Name = "SimpleButton459"
         Me.SimpleButton459.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton460
-        '
         Me.SimpleButton460.Location = New System.Drawing.Point(388, 390)
         Me.SimpleButton460.Name = "SimpleButton460"
         Me.SimpleButton460.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton461
-        '
         Me.SimpleButton461.Location = New System.Drawing.Point(514, 390)
         Me.SimpleButton461.Name = "SimpleButton461"
         Me.SimpleButton461.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton462
-        '
         Me.SimpleButton462.Location = New System.Drawing.Point(640, 390)
         Me.SimpleButton462.Name = "SimpleButton462"
         Me.SimpleButton462.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton463
-        '
         Me.SimpleButton463.Location = New System.Drawing.Point(10, 466)
         Me.SimpleButton463.Name = "SimpleButton463"
         Me.SimpleButton463.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton464
-        '
         Me.SimpleButton464.Location = New System.Drawing.Point(136, 466)
         Me.SimpleButton464.Name = "SimpleButton464"
         Me.SimpleButton464.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton465
-        '
         Me.SimpleButton465.Location = New System.Drawing.Point(262, 466)
         Me.SimpleButton465.Name = "SimpleButton465"
         Me.SimpleButton465.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton466
-        '
         Me.SimpleButton466.Location = New System.Drawing.Point(388, 466)
         Me.SimpleButton466.Name = "SimpleButton466"
         Me.SimpleButton466.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton467
-        '
         Me.SimpleButton467.Location = New System.Drawing.Point(514, 466)
         Me.SimpleButton467.Name = "SimpleButton467"
         Me.SimpleButton467.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton468
-        '
         Me.SimpleButton468.Location = New System.Drawing.Point(640, 466)
         Me.SimpleButton468.Name = "SimpleButton468"
         Me.SimpleButton468.Size = New System.Drawing.Size(120, 70)
@@ -4147,255 +2743,129 @@ Partial Class FrmShortCut
         Me.XtraTabPage15.Controls.Add(Me.SimpleButton510)
         Me.XtraTabPage15.Name = "XtraTabPage15"
         Me.XtraTabPage15.Text = "الصفحة رقم 15"
-        '
-        'SimpleButton469
-        '
         Me.SimpleButton469.Location = New System.Drawing.Point(10, 10)
         Me.SimpleButton469.Name = "SimpleButton469"
         Me.SimpleButton469.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton470
-        '
         Me.SimpleButton470.Location = New System.Drawing.Point(136, 10)
         Me.SimpleButton470.Name = "SimpleButton470"
         Me.SimpleButton470.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton471
-        '
         Me.SimpleButton471.Location = New System.Drawing.Point(262, 10)
         Me.SimpleButton471.Name = "SimpleButton471"
         Me.SimpleButton471.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton472
-        '
         Me.SimpleButton472.Location = New System.Drawing.Point(388, 10)
         Me.SimpleButton472.Name = "SimpleButton472"
         Me.SimpleButton472.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton473
-        '
         Me.SimpleButton473.Location = New System.Drawing.Point(514, 10)
         Me.SimpleButton473.Name = "SimpleButton473"
         Me.SimpleButton473.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton474
-        '
         Me.SimpleButton474.Location = New System.Drawing.Point(640, 10)
         Me.SimpleButton474.Name = "SimpleButton474"
         Me.SimpleButton474.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton475
-        '
         Me.SimpleButton475.Location = New System.Drawing.Point(10, 86)
         Me.SimpleButton475.Name = "SimpleButton475"
         Me.SimpleButton475.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton476
-        '
         Me.SimpleButton476.Location = New System.Drawing.Point(136, 86)
         Me.SimpleButton476.Name = "SimpleButton476"
         Me.SimpleButton476.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton477
-        '
         Me.SimpleButton477.Location = New System.Drawing.Point(262, 86)
         Me.SimpleButton477.Name = "SimpleButton477"
         Me.SimpleButton477.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton478
-        '
         Me.SimpleButton478.Location = New System.Drawing.Point(388, 86)
         Me.SimpleButton478.Name = "SimpleButton478"
         Me.SimpleButton478.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton479
-        '
         Me.SimpleButton479.Location = New System.Drawing.Point(514, 86)
         Me.SimpleButton479.Name = "SimpleButton479"
         Me.SimpleButton479.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton480
-        '
         Me.SimpleButton480.Location = New System.Drawing.Point(640, 86)
         Me.SimpleButton480.Name = "SimpleButton480"
         Me.SimpleButton480.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton481
-        '
         Me.SimpleButton481.Location = New System.Drawing.Point(10, 162)
         Me.SimpleButton481.Name = "SimpleButton481"
         Me.SimpleButton481.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton482
-        '
         Me.SimpleButton482.Location = New System.Drawing.Point(136, 162)
         Me.SimpleButton482.Name = "SimpleButton482"
         Me.SimpleButton482.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton483
-        '
         Me.SimpleButton483.Location = New System.Drawing.Point(262, 162)
         Me.SimpleButton483.Name = "SimpleButton483"
         Me.SimpleButton483.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton484
-        '
         Me.SimpleButton484.Location = New System.Drawing.Point(388, 162)
         Me.SimpleButton484.Name = "SimpleButton484"
         Me.SimpleButton484.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton485
-        '
         Me.SimpleButton485.Location = New System.Drawing.Point(514, 162)
         Me.SimpleButton485.Name = "SimpleButton485"
         Me.SimpleButton485.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton486
-        '
         Me.SimpleButton486.Location = New System.Drawing.Point(640, 162)
         Me.SimpleButton486.Name = "SimpleButton486"
         Me.SimpleButton486.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton487
-        '
         Me.SimpleButton487.Location = New System.Drawing.Point(10, 238)
         Me.SimpleButton487.Name = "SimpleButton487"
         Me.SimpleButton487.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton488
-        '
         Me.SimpleButton488.Location = New System.Drawing.Point(136, 238)
         Me.SimpleButton488.Name = "SimpleButton488"
         Me.SimpleButton488.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton489
-        '
         Me.SimpleButton489.Location = New System.Drawing.Point(262, 238)
         Me.SimpleButton489.Name = "SimpleButton489"
         Me.SimpleButton489.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton490
-        '
         Me.SimpleButton490.Location = New System.Drawing.Point(388, 238)
         Me.SimpleButton490.Name = "SimpleButton490"
         Me.SimpleButton490.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton491
-        '
         Me.SimpleButton491.Location = New System.Drawing.Point(514, 238)
         Me.SimpleButton491.Name = "SimpleButton491"
         Me.SimpleButton491.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton492
-        '
         Me.SimpleButton492.Location = New System.Drawing.Point(640, 238)
         Me.SimpleButton492.Name = "SimpleButton492"
         Me.SimpleButton492.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton493
-        '
         Me.SimpleButton493.Location = New System.Drawing.Point(10, 314)
         Me.SimpleButton493.Name = "SimpleButton493"
         Me.SimpleButton493.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton494
-        '
         Me.SimpleButton494.Location = New System.Drawing.Point(136, 314)
         Me.SimpleButton494.Name = "SimpleButton494"
         Me.SimpleButton494.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton495
-        '
         Me.SimpleButton495.Location = New System.Drawing.Point(262, 314)
         Me.SimpleButton495.Name = "SimpleButton495"
         Me.SimpleButton495.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton496
-        '
         Me.SimpleButton496.Location = New System.Drawing.Point(388, 314)
         Me.SimpleButton496.Name = "SimpleButton496"
         Me.SimpleButton496.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton497
-        '
         Me.SimpleButton497.Location = New System.Drawing.Point(514, 314)
         Me.SimpleButton497.Name = "SimpleButton497"
         Me.SimpleButton497.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton498
-        '
         Me.SimpleButton498.Location = New System.Drawing.Point(640, 314)
         Me.SimpleButton498.Name = "SimpleButton498"
         Me.SimpleButton498.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton499
-        '
         Me.SimpleButton499.Location = New System.Drawing.Point(10, 390)
         Me.SimpleButton499.Name = "SimpleButton499"
         Me.SimpleButton499.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton500
-        '
         Me.SimpleButton500.Location = New System.Drawing.Point(136, 390)
         Me.SimpleButton500.Name = "SimpleButton500"
         Me.SimpleButton500.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton501
-        '
         Me.SimpleButton501.Location = New System.Drawing.Point(262, 390)
         Me.SimpleButton501.Name = "SimpleButton501"
         Me.SimpleButton501.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton502
-        '
         Me.SimpleButton502.Location = New System.Drawing.Point(388, 390)
         Me.SimpleButton502.Name = "SimpleButton502"
         Me.SimpleButton502.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton503
-        '
         Me.SimpleButton503.Location = New System.Drawing.Point(514, 390)
         Me.SimpleButton503.Name = "SimpleButton503"
         Me.SimpleButton503.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton504
-        '
         Me.SimpleButton504.Location = New System.Drawing.Point(640, 390)
         Me.SimpleButton504.Name = "SimpleButton504"
         Me.SimpleButton504.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton505
-        '
         Me.SimpleButton505.Location = New System.Drawing.Point(10, 466)
         Me.SimpleButton505.Name = "SimpleButton505"
         Me.SimpleButton505.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton506
-        '
         Me.SimpleButton506.Location = New System.Drawing.Point(136, 466)
         Me.SimpleButton506.Name = "SimpleButton506"
         Me.SimpleButton506.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton507
-        '
         Me.SimpleButton507.Location = New System.Drawing.Point(262, 466)
         Me.SimpleButton507.Name = "SimpleButton507"
         Me.SimpleButton507.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton508
-        '
         Me.SimpleButton508.Location = New System.Drawing.Point(388, 466)
         Me.SimpleButton508.Name = "SimpleButton508"
         Me.SimpleButton508.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton509
-        '
         Me.SimpleButton509.Location = New System.Drawing.Point(514, 466)
         Me.SimpleButton509.Name = "SimpleButton509"
         Me.SimpleButton509.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton510
-        '
         Me.SimpleButton510.Location = New System.Drawing.Point(640, 466)
         Me.SimpleButton510.Name = "SimpleButton510"
         Me.SimpleButton510.Size = New System.Drawing.Size(120, 70)
@@ -4446,255 +2916,129 @@ Partial Class FrmShortCut
         Me.XtraTabPage16.Controls.Add(Me.SimpleButton552)
         Me.XtraTabPage16.Name = "XtraTabPage16"
         Me.XtraTabPage16.Text = "الصفحة رقم 16"
-        '
-        'SimpleButton511
-        '
         Me.SimpleButton511.Location = New System.Drawing.Point(10, 10)
         Me.SimpleButton511.Name = "SimpleButton511"
         Me.SimpleButton511.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton512
-        '
         Me.SimpleButton512.Location = New System.Drawing.Point(136, 10)
         Me.SimpleButton512.Name = "SimpleButton512"
         Me.SimpleButton512.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton513
-        '
         Me.SimpleButton513.Location = New System.Drawing.Point(262, 10)
         Me.SimpleButton513.Name = "SimpleButton513"
         Me.SimpleButton513.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton514
-        '
         Me.SimpleButton514.Location = New System.Drawing.Point(388, 10)
         Me.SimpleButton514.Name = "SimpleButton514"
         Me.SimpleButton514.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton515
-        '
         Me.SimpleButton515.Location = New System.Drawing.Point(514, 10)
         Me.SimpleButton515.Name = "SimpleButton515"
         Me.SimpleButton515.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton516
-        '
         Me.SimpleButton516.Location = New System.Drawing.Point(640, 10)
         Me.SimpleButton516.Name = "SimpleButton516"
         Me.SimpleButton516.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton517
-        '
         Me.SimpleButton517.Location = New System.Drawing.Point(10, 86)
         Me.SimpleButton517.Name = "SimpleButton517"
         Me.SimpleButton517.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton518
-        '
         Me.SimpleButton518.Location = New System.Drawing.Point(136, 86)
         Me.SimpleButton518.Name = "SimpleButton518"
         Me.SimpleButton518.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton519
-        '
         Me.SimpleButton519.Location = New System.Drawing.Point(262, 86)
         Me.SimpleButton519.Name = "SimpleButton519"
         Me.SimpleButton519.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton520
-        '
         Me.SimpleButton520.Location = New System.Drawing.Point(388, 86)
         Me.SimpleButton520.Name = "SimpleButton520"
         Me.SimpleButton520.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton521
-        '
         Me.SimpleButton521.Location = New System.Drawing.Point(514, 86)
         Me.SimpleButton521.Name = "SimpleButton521"
         Me.SimpleButton521.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton522
-        '
         Me.SimpleButton522.Location = New System.Drawing.Point(640, 86)
         Me.SimpleButton522.Name = "SimpleButton522"
         Me.SimpleButton522.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton523
-        '
         Me.SimpleButton523.Location = New System.Drawing.Point(10, 162)
         Me.SimpleButton523.Name = "SimpleButton523"
         Me.SimpleButton523.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton524
-        '
         Me.SimpleButton524.Location = New System.Drawing.Point(136, 162)
         Me.SimpleButton524.Name = "SimpleButton524"
         Me.SimpleButton524.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton525
-        '
         Me.SimpleButton525.Location = New System.Drawing.Point(262, 162)
         Me.SimpleButton525.Name = "SimpleButton525"
         Me.SimpleButton525.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton526
-        '
         Me.SimpleButton526.Location = New System.Drawing.Point(388, 162)
         Me.SimpleButton526.Name = "SimpleButton526"
         Me.SimpleButton526.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton527
-        '
         Me.SimpleButton527.Location = New System.Drawing.Point(514, 162)
         Me.SimpleButton527.Name = "SimpleButton527"
         Me.SimpleButton527.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton528
-        '
         Me.SimpleButton528.Location = New System.Drawing.Point(640, 162)
         Me.SimpleButton528.Name = "SimpleButton528"
         Me.SimpleButton528.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton529
-        '
         Me.SimpleButton529.Location = New System.Drawing.Point(10, 238)
         Me.SimpleButton529.Name = "SimpleButton529"
         Me.SimpleButton529.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton530
-        '
         Me.SimpleButton530.Location = New System.Drawing.Point(136, 238)
         Me.SimpleButton530.Name = "SimpleButton530"
         Me.SimpleButton530.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton531
-        '
         Me.SimpleButton531.Location = New System.Drawing.Point(262, 238)
         Me.SimpleButton531.Name = "SimpleButton531"
         Me.SimpleButton531.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton532
-        '
         Me.SimpleButton532.Location = New System.Drawing.Point(388, 238)
         Me.SimpleButton532.Name = "SimpleButton532"
         Me.SimpleButton532.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton533
-        '
         Me.SimpleButton533.Location = New System.Drawing.Point(514, 238)
         Me.SimpleButton533.Name = "SimpleButton533"
         Me.SimpleButton533.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton534
-        '
         Me.SimpleButton534.Location = New System.Drawing.Point(640, 238)
         Me.SimpleButton534.Name = "SimpleButton534"
         Me.SimpleButton534.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton535
-        '
         Me.SimpleButton535.Location = New System.Drawing.Point(10, 314)
         Me.SimpleButton535.Name = "SimpleButton535"
         Me.SimpleButton535.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton536
-        '
         Me.SimpleButton536.Location = New System.Drawing.Point(136, 314)
         Me.SimpleButton536.Name = "SimpleButton536"
         Me.SimpleButton536.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton537
-        '
         Me.SimpleButton537.Location = New System.Drawing.Point(262, 314)
         Me.SimpleButton537.Name = "SimpleButton537"
         Me.SimpleButton537.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton538
-        '
         Me.SimpleButton538.Location = New System.Drawing.Point(388, 314)
         Me.SimpleButton538.Name = "SimpleButton538"
         Me.SimpleButton538.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton539
-        '
         Me.SimpleButton539.Location = New System.Drawing.Point(514, 314)
         Me.SimpleButton539.Name = "SimpleButton539"
         Me.SimpleButton539.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton540
-        '
         Me.SimpleButton540.Location = New System.Drawing.Point(640, 314)
         Me.SimpleButton540.Name = "SimpleButton540"
         Me.SimpleButton540.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton541
-        '
         Me.SimpleButton541.Location = New System.Drawing.Point(10, 390)
         Me.SimpleButton541.Name = "SimpleButton541"
         Me.SimpleButton541.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton542
-        '
         Me.SimpleButton542.Location = New System.Drawing.Point(136, 390)
         Me.SimpleButton542.Name = "SimpleButton542"
         Me.SimpleButton542.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton543
-        '
         Me.SimpleButton543.Location = New System.Drawing.Point(262, 390)
         Me.SimpleButton543.Name = "SimpleButton543"
         Me.SimpleButton543.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton544
-        '
         Me.SimpleButton544.Location = New System.Drawing.Point(388, 390)
         Me.SimpleButton544.Name = "SimpleButton544"
         Me.SimpleButton544.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton545
-        '
         Me.SimpleButton545.Location = New System.Drawing.Point(514, 390)
         Me.SimpleButton545.Name = "SimpleButton545"
         Me.SimpleButton545.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton546
-        '
         Me.SimpleButton546.Location = New System.Drawing.Point(640, 390)
         Me.SimpleButton546.Name = "SimpleButton546"
         Me.SimpleButton546.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton547
-        '
         Me.SimpleButton547.Location = New System.Drawing.Point(10, 466)
         Me.SimpleButton547.Name = "SimpleButton547"
         Me.SimpleButton547.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton548
-        '
         Me.SimpleButton548.Location = New System.Drawing.Point(136, 466)
         Me.SimpleButton548.Name = "SimpleButton548"
         Me.SimpleButton548.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton549
-        '
         Me.SimpleButton549.Location = New System.Drawing.Point(262, 466)
         Me.SimpleButton549.Name = "SimpleButton549"
         Me.SimpleButton549.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton550
-        '
         Me.SimpleButton550.Location = New System.Drawing.Point(388, 466)
         Me.SimpleButton550.Name = "SimpleButton550"
         Me.SimpleButton550.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton551
-        '
         Me.SimpleButton551.Location = New System.Drawing.Point(514, 466)
         Me.SimpleButton551.Name = "SimpleButton551"
         Me.SimpleButton551.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton552
-        '
         Me.SimpleButton552.Location = New System.Drawing.Point(640, 466)
         Me.SimpleButton552.Name = "SimpleButton552"
         Me.SimpleButton552.Size = New System.Drawing.Size(120, 70)
@@ -4745,255 +3089,129 @@ Partial Class FrmShortCut
         Me.XtraTabPage17.Controls.Add(Me.SimpleButton594)
         Me.XtraTabPage17.Name = "XtraTabPage17"
         Me.XtraTabPage17.Text = "الصفحة رقم 17"
-        '
-        'SimpleButton553
-        '
         Me.SimpleButton553.Location = New System.Drawing.Point(10, 10)
         Me.SimpleButton553.Name = "SimpleButton553"
         Me.SimpleButton553.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton554
-        '
         Me.SimpleButton554.Location = New System.Drawing.Point(136, 10)
         Me.SimpleButton554.Name = "SimpleButton554"
         Me.SimpleButton554.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton555
-        '
         Me.SimpleButton555.Location = New System.Drawing.Point(262, 10)
         Me.SimpleButton555.Name = "SimpleButton555"
         Me.SimpleButton555.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton556
-        '
         Me.SimpleButton556.Location = New System.Drawing.Point(388, 10)
         Me.SimpleButton556.Name = "SimpleButton556"
         Me.SimpleButton556.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton557
-        '
         Me.SimpleButton557.Location = New System.Drawing.Point(514, 10)
         Me.SimpleButton557.Name = "SimpleButton557"
         Me.SimpleButton557.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton558
-        '
         Me.SimpleButton558.Location = New System.Drawing.Point(640, 10)
         Me.SimpleButton558.Name = "SimpleButton558"
         Me.SimpleButton558.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton559
-        '
         Me.SimpleButton559.Location = New System.Drawing.Point(10, 86)
         Me.SimpleButton559.Name = "SimpleButton559"
         Me.SimpleButton559.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton560
-        '
         Me.SimpleButton560.Location = New System.Drawing.Point(136, 86)
         Me.SimpleButton560.Name = "SimpleButton560"
         Me.SimpleButton560.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton561
-        '
         Me.SimpleButton561.Location = New System.Drawing.Point(262, 86)
         Me.SimpleButton561.Name = "SimpleButton561"
         Me.SimpleButton561.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton562
-        '
         Me.SimpleButton562.Location = New System.Drawing.Point(388, 86)
         Me.SimpleButton562.Name = "SimpleButton562"
         Me.SimpleButton562.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton563
-        '
         Me.SimpleButton563.Location = New System.Drawing.Point(514, 86)
         Me.SimpleButton563.Name = "SimpleButton563"
         Me.SimpleButton563.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton564
-        '
         Me.SimpleButton564.Location = New System.Drawing.Point(640, 86)
         Me.SimpleButton564.Name = "SimpleButton564"
         Me.SimpleButton564.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton565
-        '
         Me.SimpleButton565.Location = New System.Drawing.Point(10, 162)
         Me.SimpleButton565.Name = "SimpleButton565"
         Me.SimpleButton565.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton566
-        '
         Me.SimpleButton566.Location = New System.Drawing.Point(136, 162)
         Me.SimpleButton566.Name = "SimpleButton566"
         Me.SimpleButton566.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton567
-        '
         Me.SimpleButton567.Location = New System.Drawing.Point(262, 162)
         Me.SimpleButton567.Name = "SimpleButton567"
         Me.SimpleButton567.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton568
-        '
         Me.SimpleButton568.Location = New System.Drawing.Point(388, 162)
         Me.SimpleButton568.Name = "SimpleButton568"
         Me.SimpleButton568.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton569
-        '
         Me.SimpleButton569.Location = New System.Drawing.Point(514, 162)
         Me.SimpleButton569.Name = "SimpleButton569"
         Me.SimpleButton569.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton570
-        '
         Me.SimpleButton570.Location = New System.Drawing.Point(640, 162)
         Me.SimpleButton570.Name = "SimpleButton570"
         Me.SimpleButton570.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton571
-        '
         Me.SimpleButton571.Location = New System.Drawing.Point(10, 238)
         Me.SimpleButton571.Name = "SimpleButton571"
         Me.SimpleButton571.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton572
-        '
         Me.SimpleButton572.Location = New System.Drawing.Point(136, 238)
         Me.SimpleButton572.Name = "SimpleButton572"
         Me.SimpleButton572.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton573
-        '
         Me.SimpleButton573.Location = New System.Drawing.Point(262, 238)
         Me.SimpleButton573.Name = "SimpleButton573"
         Me.SimpleButton573.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton574
-        '
         Me.SimpleButton574.Location = New System.Drawing.Point(388, 238)
         Me.SimpleButton574.Name = "SimpleButton574"
         Me.SimpleButton574.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton575
-        '
         Me.SimpleButton575.Location = New System.Drawing.Point(514, 238)
         Me.SimpleButton575.Name = "SimpleButton575"
         Me.SimpleButton575.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton576
-        '
         Me.SimpleButton576.Location = New System.Drawing.Point(640, 238)
         Me.SimpleButton576.Name = "SimpleButton576"
         Me.SimpleButton576.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton577
-        '
         Me.SimpleButton577.Location = New System.Drawing.Point(10, 314)
         Me.SimpleButton577.Name = "SimpleButton577"
         Me.SimpleButton577.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton578
-        '
         Me.SimpleButton578.Location = New System.Drawing.Point(136, 314)
         Me.SimpleButton578.Name = "SimpleButton578"
         Me.SimpleButton578.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton579
-        '
         Me.SimpleButton579.Location = New System.Drawing.Point(262, 314)
         Me.SimpleButton579.Name = "SimpleButton579"
         Me.SimpleButton579.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton580
-        '
         Me.SimpleButton580.Location = New System.Drawing.Point(388, 314)
         Me.SimpleButton580.Name = "SimpleButton580"
         Me.SimpleButton580.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton581
-        '
         Me.SimpleButton581.Location = New System.Drawing.Point(514, 314)
         Me.SimpleButton581.Name = "SimpleButton581"
         Me.SimpleButton581.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton582
-        '
         Me.SimpleButton582.Location = New System.Drawing.Point(640, 314)
         Me.SimpleButton582.Name = "SimpleButton582"
         Me.SimpleButton582.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton583
-        '
         Me.SimpleButton583.Location = New System.Drawing.Point(10, 390)
         Me.SimpleButton583.Name = "SimpleButton583"
         Me.SimpleButton583.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton584
-        '
         Me.SimpleButton584.Location = New System.Drawing.Point(136, 390)
         Me.SimpleButton584.Name = "SimpleButton584"
         Me.SimpleButton584.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton585
-        '
         Me.SimpleButton585.Location = New System.Drawing.Point(262, 390)
         Me.SimpleButton585.Name = "SimpleButton585"
         Me.SimpleButton585.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton586
-        '
         Me.SimpleButton586.Location = New System.Drawing.Point(388, 390)
         Me.SimpleButton586.Name = "SimpleButton586"
         Me.SimpleButton586.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton587
-        '
         Me.SimpleButton587.Location = New System.Drawing.Point(514, 390)
         Me.SimpleButton587.Name = "SimpleButton587"
         Me.SimpleButton587.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton588
-        '
         Me.SimpleButton588.Location = New System.Drawing.Point(640, 390)
         Me.SimpleButton588.Name = "SimpleButton588"
         Me.SimpleButton588.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton589
-        '
         Me.SimpleButton589.Location = New System.Drawing.Point(10, 466)
         Me.SimpleButton589.Name = "SimpleButton589"
         Me.SimpleButton589.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton590
-        '
         Me.SimpleButton590.Location = New System.Drawing.Point(136, 466)
         Me.SimpleButton590.Name = "SimpleButton590"
         Me.SimpleButton590.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton591
-        '
         Me.SimpleButton591.Location = New System.Drawing.Point(262, 466)
         Me.SimpleButton591.Name = "SimpleButton591"
         Me.SimpleButton591.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton592
-        '
         Me.SimpleButton592.Location = New System.Drawing.Point(388, 466)
         Me.SimpleButton592.Name = "SimpleButton592"
         Me.SimpleButton592.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton593
-        '
         Me.SimpleButton593.Location = New System.Drawing.Point(514, 466)
         Me.SimpleButton593.Name = "SimpleButton593"
         Me.SimpleButton593.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton594
-        '
         Me.SimpleButton594.Location = New System.Drawing.Point(640, 466)
         Me.SimpleButton594.Name = "SimpleButton594"
         Me.SimpleButton594.Size = New System.Drawing.Size(120, 70)
@@ -5044,255 +3262,129 @@ Partial Class FrmShortCut
         Me.XtraTabPage18.Controls.Add(Me.SimpleButton636)
         Me.XtraTabPage18.Name = "XtraTabPage18"
         Me.XtraTabPage18.Text = "الصفحة رقم 18"
-        '
-        'SimpleButton595
-        '
         Me.SimpleButton595.Location = New System.Drawing.Point(10, 10)
         Me.SimpleButton595.Name = "SimpleButton595"
         Me.SimpleButton595.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton596
-        '
         Me.SimpleButton596.Location = New System.Drawing.Point(136, 10)
         Me.SimpleButton596.Name = "SimpleButton596"
         Me.SimpleButton596.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton597
-        '
         Me.SimpleButton597.Location = New System.Drawing.Point(262, 10)
         Me.SimpleButton597.Name = "SimpleButton597"
         Me.SimpleButton597.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton598
-        '
         Me.SimpleButton598.Location = New System.Drawing.Point(388, 10)
         Me.SimpleButton598.Name = "SimpleButton598"
         Me.SimpleButton598.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton599
-        '
         Me.SimpleButton599.Location = New System.Drawing.Point(514, 10)
         Me.SimpleButton599.Name = "SimpleButton599"
         Me.SimpleButton599.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton600
-        '
         Me.SimpleButton600.Location = New System.Drawing.Point(640, 10)
         Me.SimpleButton600.Name = "SimpleButton600"
         Me.SimpleButton600.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton601
-        '
         Me.SimpleButton601.Location = New System.Drawing.Point(10, 86)
         Me.SimpleButton601.Name = "SimpleButton601"
         Me.SimpleButton601.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton602
-        '
         Me.SimpleButton602.Location = New System.Drawing.Point(136, 86)
         Me.SimpleButton602.Name = "SimpleButton602"
         Me.SimpleButton602.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton603
-        '
         Me.SimpleButton603.Location = New System.Drawing.Point(262, 86)
         Me.SimpleButton603.Name = "SimpleButton603"
         Me.SimpleButton603.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton604
-        '
         Me.SimpleButton604.Location = New System.Drawing.Point(388, 86)
         Me.SimpleButton604.Name = "SimpleButton604"
         Me.SimpleButton604.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton605
-        '
         Me.SimpleButton605.Location = New System.Drawing.Point(514, 86)
         Me.SimpleButton605.Name = "SimpleButton605"
         Me.SimpleButton605.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton606
-        '
         Me.SimpleButton606.Location = New System.Drawing.Point(640, 86)
         Me.SimpleButton606.Name = "SimpleButton606"
         Me.SimpleButton606.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton607
-        '
         Me.SimpleButton607.Location = New System.Drawing.Point(10, 162)
         Me.SimpleButton607.Name = "SimpleButton607"
         Me.SimpleButton607.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton608
-        '
         Me.SimpleButton608.Location = New System.Drawing.Point(136, 162)
         Me.SimpleButton608.Name = "SimpleButton608"
         Me.SimpleButton608.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton609
-        '
         Me.SimpleButton609.Location = New System.Drawing.Point(262, 162)
         Me.SimpleButton609.Name = "SimpleButton609"
         Me.SimpleButton609.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton610
-        '
         Me.SimpleButton610.Location = New System.Drawing.Point(388, 162)
         Me.SimpleButton610.Name = "SimpleButton610"
         Me.SimpleButton610.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton611
-        '
         Me.SimpleButton611.Location = New System.Drawing.Point(514, 162)
         Me.SimpleButton611.Name = "SimpleButton611"
         Me.SimpleButton611.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton612
-        '
         Me.SimpleButton612.Location = New System.Drawing.Point(640, 162)
         Me.SimpleButton612.Name = "SimpleButton612"
         Me.SimpleButton612.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton613
-        '
         Me.SimpleButton613.Location = New System.Drawing.Point(10, 238)
         Me.SimpleButton613.Name = "SimpleButton613"
         Me.SimpleButton613.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton614
-        '
         Me.SimpleButton614.Location = New System.Drawing.Point(136, 238)
         Me.SimpleButton614.Name = "SimpleButton614"
         Me.SimpleButton614.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton615
-        '
         Me.SimpleButton615.Location = New System.Drawing.Point(262, 238)
         Me.SimpleButton615.Name = "SimpleButton615"
         Me.SimpleButton615.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton616
-        '
         Me.SimpleButton616.Location = New System.Drawing.Point(388, 238)
         Me.SimpleButton616.Name = "SimpleButton616"
         Me.SimpleButton616.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton617
-        '
         Me.SimpleButton617.Location = New System.Drawing.Point(514, 238)
         Me.SimpleButton617.Name = "SimpleButton617"
         Me.SimpleButton617.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton618
-        '
         Me.SimpleButton618.Location = New System.Drawing.Point(640, 238)
         Me.SimpleButton618.Name = "SimpleButton618"
         Me.SimpleButton618.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton619
-        '
         Me.SimpleButton619.Location = New System.Drawing.Point(10, 314)
         Me.SimpleButton619.Name = "SimpleButton619"
         Me.SimpleButton619.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton620
-        '
         Me.SimpleButton620.Location = New System.Drawing.Point(136, 314)
         Me.SimpleButton620.Name = "SimpleButton620"
         Me.SimpleButton620.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton621
-        '
         Me.SimpleButton621.Location = New System.Drawing.Point(262, 314)
         Me.SimpleButton621.Name = "SimpleButton621"
         Me.SimpleButton621.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton622
-        '
         Me.SimpleButton622.Location = New System.Drawing.Point(388, 314)
         Me.SimpleButton622.Name = "SimpleButton622"
         Me.SimpleButton622.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton623
-        '
         Me.SimpleButton623.Location = New System.Drawing.Point(514, 314)
         Me.SimpleButton623.Name = "SimpleButton623"
         Me.SimpleButton623.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton624
-        '
         Me.SimpleButton624.Location = New System.Drawing.Point(640, 314)
         Me.SimpleButton624.Name = "SimpleButton624"
         Me.SimpleButton624.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton625
-        '
         Me.SimpleButton625.Location = New System.Drawing.Point(10, 390)
         Me.SimpleButton625.Name = "SimpleButton625"
         Me.SimpleButton625.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton626
-        '
         Me.SimpleButton626.Location = New System.Drawing.Point(136, 390)
         Me.SimpleButton626.Name = "SimpleButton626"
         Me.SimpleButton626.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton627
-        '
         Me.SimpleButton627.Location = New System.Drawing.Point(262, 390)
         Me.SimpleButton627.Name = "SimpleButton627"
         Me.SimpleButton627.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton628
-        '
         Me.SimpleButton628.Location = New System.Drawing.Point(388, 390)
         Me.SimpleButton628.Name = "SimpleButton628"
         Me.SimpleButton628.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton629
-        '
         Me.SimpleButton629.Location = New System.Drawing.Point(514, 390)
         Me.SimpleButton629.Name = "SimpleButton629"
         Me.SimpleButton629.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton630
-        '
         Me.SimpleButton630.Location = New System.Drawing.Point(640, 390)
         Me.SimpleButton630.Name = "SimpleButton630"
         Me.SimpleButton630.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton631
-        '
         Me.SimpleButton631.Location = New System.Drawing.Point(10, 466)
         Me.SimpleButton631.Name = "SimpleButton631"
         Me.SimpleButton631.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton632
-        '
         Me.SimpleButton632.Location = New System.Drawing.Point(136, 466)
         Me.SimpleButton632.Name = "SimpleButton632"
         Me.SimpleButton632.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton633
-        '
         Me.SimpleButton633.Location = New System.Drawing.Point(262, 466)
         Me.SimpleButton633.Name = "SimpleButton633"
         Me.SimpleButton633.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton634
-        '
         Me.SimpleButton634.Location = New System.Drawing.Point(388, 466)
         Me.SimpleButton634.Name = "SimpleButton634"
         Me.SimpleButton634.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton635
-        '
         Me.SimpleButton635.Location = New System.Drawing.Point(514, 466)
         Me.SimpleButton635.Name = "SimpleButton635"
         Me.SimpleButton635.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton636
-        '
         Me.SimpleButton636.Location = New System.Drawing.Point(640, 466)
         Me.SimpleButton636.Name = "SimpleButton636"
         Me.SimpleButton636.Size = New System.Drawing.Size(120, 70)
@@ -5343,255 +3435,129 @@ Partial Class FrmShortCut
         Me.XtraTabPage19.Controls.Add(Me.SimpleButton678)
         Me.XtraTabPage19.Name = "XtraTabPage19"
         Me.XtraTabPage19.Text = "الصفحة رقم 19"
-        '
-        'SimpleButton637
-        '
         Me.SimpleButton637.Location = New System.Drawing.Point(10, 10)
         Me.SimpleButton637.Name = "SimpleButton637"
         Me.SimpleButton637.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton638
-        '
         Me.SimpleButton638.Location = New System.Drawing.Point(136, 10)
         Me.SimpleButton638.Name = "SimpleButton638"
         Me.SimpleButton638.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton639
-        '
         Me.SimpleButton639.Location = New System.Drawing.Point(262, 10)
         Me.SimpleButton639.Name = "SimpleButton639"
         Me.SimpleButton639.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton640
-        '
         Me.SimpleButton640.Location = New System.Drawing.Point(388, 10)
         Me.SimpleButton640.Name = "SimpleButton640"
         Me.SimpleButton640.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton641
-        '
         Me.SimpleButton641.Location = New System.Drawing.Point(514, 10)
         Me.SimpleButton641.Name = "SimpleButton641"
         Me.SimpleButton641.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton642
-        '
         Me.SimpleButton642.Location = New System.Drawing.Point(640, 10)
         Me.SimpleButton642.Name = "SimpleButton642"
         Me.SimpleButton642.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton643
-        '
         Me.SimpleButton643.Location = New System.Drawing.Point(10, 86)
         Me.SimpleButton643.Name = "SimpleButton643"
         Me.SimpleButton643.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton644
-        '
         Me.SimpleButton644.Location = New System.Drawing.Point(136, 86)
         Me.SimpleButton644.Name = "SimpleButton644"
         Me.SimpleButton644.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton645
-        '
         Me.SimpleButton645.Location = New System.Drawing.Point(262, 86)
         Me.SimpleButton645.Name = "SimpleButton645"
         Me.SimpleButton645.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton646
-        '
         Me.SimpleButton646.Location = New System.Drawing.Point(388, 86)
         Me.SimpleButton646.Name = "SimpleButton646"
         Me.SimpleButton646.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton647
-        '
         Me.SimpleButton647.Location = New System.Drawing.Point(514, 86)
         Me.SimpleButton647.Name = "SimpleButton647"
         Me.SimpleButton647.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton648
-        '
         Me.SimpleButton648.Location = New System.Drawing.Point(640, 86)
         Me.SimpleButton648.Name = "SimpleButton648"
         Me.SimpleButton648.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton649
-        '
         Me.SimpleButton649.Location = New System.Drawing.Point(10, 162)
         Me.SimpleButton649.Name = "SimpleButton649"
         Me.SimpleButton649.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton650
-        '
         Me.SimpleButton650.Location = New System.Drawing.Point(136, 162)
         Me.SimpleButton650.Name = "SimpleButton650"
         Me.SimpleButton650.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton651
-        '
         Me.SimpleButton651.Location = New System.Drawing.Point(262, 162)
         Me.SimpleButton651.Name = "SimpleButton651"
         Me.SimpleButton651.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton652
-        '
         Me.SimpleButton652.Location = New System.Drawing.Point(388, 162)
         Me.SimpleButton652.Name = "SimpleButton652"
         Me.SimpleButton652.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton653
-        '
         Me.SimpleButton653.Location = New System.Drawing.Point(514, 162)
         Me.SimpleButton653.Name = "SimpleButton653"
         Me.SimpleButton653.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton654
-        '
         Me.SimpleButton654.Location = New System.Drawing.Point(640, 162)
         Me.SimpleButton654.Name = "SimpleButton654"
         Me.SimpleButton654.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton655
-        '
         Me.SimpleButton655.Location = New System.Drawing.Point(10, 238)
         Me.SimpleButton655.Name = "SimpleButton655"
         Me.SimpleButton655.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton656
-        '
         Me.SimpleButton656.Location = New System.Drawing.Point(136, 238)
         Me.SimpleButton656.Name = "SimpleButton656"
         Me.SimpleButton656.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton657
-        '
         Me.SimpleButton657.Location = New System.Drawing.Point(262, 238)
         Me.SimpleButton657.Name = "SimpleButton657"
         Me.SimpleButton657.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton658
-        '
         Me.SimpleButton658.Location = New System.Drawing.Point(388, 238)
         Me.SimpleButton658.Name = "SimpleButton658"
         Me.SimpleButton658.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton659
-        '
         Me.SimpleButton659.Location = New System.Drawing.Point(514, 238)
         Me.SimpleButton659.Name = "SimpleButton659"
         Me.SimpleButton659.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton660
-        '
         Me.SimpleButton660.Location = New System.Drawing.Point(640, 238)
         Me.SimpleButton660.Name = "SimpleButton660"
         Me.SimpleButton660.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton661
-        '
         Me.SimpleButton661.Location = New System.Drawing.Point(10, 314)
         Me.SimpleButton661.Name = "SimpleButton661"
         Me.SimpleButton661.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton662
-        '
         Me.SimpleButton662.Location = New System.Drawing.Point(136, 314)
         Me.SimpleButton662.Name = "SimpleButton662"
         Me.SimpleButton662.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton663
-        '
         Me.SimpleButton663.Location = New System.Drawing.Point(262, 314)
         Me.SimpleButton663.Name = "SimpleButton663"
         Me.SimpleButton663.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton664
-        '
         Me.SimpleButton664.Location = New System.Drawing.Point(388, 314)
         Me.SimpleButton664.Name = "SimpleButton664"
         Me.SimpleButton664.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton665
-        '
         Me.SimpleButton665.Location = New System.Drawing.Point(514, 314)
         Me.SimpleButton665.Name = "SimpleButton665"
         Me.SimpleButton665.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton666
-        '
         Me.SimpleButton666.Location = New System.Drawing.Point(640, 314)
         Me.SimpleButton666.Name = "SimpleButton666"
         Me.SimpleButton666.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton667
-        '
         Me.SimpleButton667.Location = New System.Drawing.Point(10, 390)
         Me.SimpleButton667.Name = "SimpleButton667"
         Me.SimpleButton667.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton668
-        '
         Me.SimpleButton668.Location = New System.Drawing.Point(136, 390)
         Me.SimpleButton668.Name = "SimpleButton668"
         Me.SimpleButton668.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton669
-        '
         Me.SimpleButton669.Location = New System.Drawing.Point(262, 390)
         Me.SimpleButton669.Name = "SimpleButton669"
         Me.SimpleButton669.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton670
-        '
         Me.SimpleButton670.Location = New System.Drawing.Point(388, 390)
         Me.SimpleButton670.Name = "SimpleButton670"
         Me.SimpleButton670.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton671
-        '
         Me.SimpleButton671.Location = New System.Drawing.Point(514, 390)
         Me.SimpleButton671.Name = "SimpleButton671"
         Me.SimpleButton671.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton672
-        '
         Me.SimpleButton672.Location = New System.Drawing.Point(640, 390)
         Me.SimpleButton672.Name = "SimpleButton672"
         Me.SimpleButton672.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton673
-        '
         Me.SimpleButton673.Location = New System.Drawing.Point(10, 466)
         Me.SimpleButton673.Name = "SimpleButton673"
         Me.SimpleButton673.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton674
-        '
         Me.SimpleButton674.Location = New System.Drawing.Point(136, 466)
         Me.SimpleButton674.Name = "SimpleButton674"
         Me.SimpleButton674.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton675
-        '
         Me.SimpleButton675.Location = New System.Drawing.Point(262, 466)
         Me.SimpleButton675.Name = "SimpleButton675"
         Me.SimpleButton675.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton676
-        '
         Me.SimpleButton676.Location = New System.Drawing.Point(388, 466)
         Me.SimpleButton676.Name = "SimpleButton676"
         Me.SimpleButton676.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton677
-        '
         Me.SimpleButton677.Location = New System.Drawing.Point(514, 466)
         Me.SimpleButton677.Name = "SimpleButton677"
         Me.SimpleButton677.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton678
-        '
         Me.SimpleButton678.Location = New System.Drawing.Point(640, 466)
         Me.SimpleButton678.Name = "SimpleButton678"
         Me.SimpleButton678.Size = New System.Drawing.Size(120, 70)
@@ -5642,255 +3608,129 @@ Partial Class FrmShortCut
         Me.XtraTabPage20.Controls.Add(Me.SimpleButton720)
         Me.XtraTabPage20.Name = "XtraTabPage20"
         Me.XtraTabPage20.Text = "الصفحة رقم 20"
-        '
-        'SimpleButton679
-        '
         Me.SimpleButton679.Location = New System.Drawing.Point(10, 10)
         Me.SimpleButton679.Name = "SimpleButton679"
         Me.SimpleButton679.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton680
-        '
         Me.SimpleButton680.Location = New System.Drawing.Point(136, 10)
         Me.SimpleButton680.Name = "SimpleButton680"
         Me.SimpleButton680.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton681
-        '
         Me.SimpleButton681.Location = New System.Drawing.Point(262, 10)
         Me.SimpleButton681.Name = "SimpleButton681"
         Me.SimpleButton681.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton682
-        '
         Me.SimpleButton682.Location = New System.Drawing.Point(388, 10)
         Me.SimpleButton682.Name = "SimpleButton682"
         Me.SimpleButton682.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton683
-        '
         Me.SimpleButton683.Location = New System.Drawing.Point(514, 10)
         Me.SimpleButton683.Name = "SimpleButton683"
         Me.SimpleButton683.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton684
-        '
         Me.SimpleButton684.Location = New System.Drawing.Point(640, 10)
         Me.SimpleButton684.Name = "SimpleButton684"
         Me.SimpleButton684.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton685
-        '
         Me.SimpleButton685.Location = New System.Drawing.Point(10, 86)
         Me.SimpleButton685.Name = "SimpleButton685"
         Me.SimpleButton685.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton686
-        '
         Me.SimpleButton686.Location = New System.Drawing.Point(136, 86)
         Me.SimpleButton686.Name = "SimpleButton686"
         Me.SimpleButton686.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton687
-        '
         Me.SimpleButton687.Location = New System.Drawing.Point(262, 86)
         Me.SimpleButton687.Name = "SimpleButton687"
         Me.SimpleButton687.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton688
-        '
         Me.SimpleButton688.Location = New System.Drawing.Point(388, 86)
         Me.SimpleButton688.Name = "SimpleButton688"
         Me.SimpleButton688.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton689
-        '
         Me.SimpleButton689.Location = New System.Drawing.Point(514, 86)
         Me.SimpleButton689.Name = "SimpleButton689"
         Me.SimpleButton689.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton690
-        '
         Me.SimpleButton690.Location = New System.Drawing.Point(640, 86)
         Me.SimpleButton690.Name = "SimpleButton690"
         Me.SimpleButton690.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton691
-        '
         Me.SimpleButton691.Location = New System.Drawing.Point(10, 162)
         Me.SimpleButton691.Name = "SimpleButton691"
         Me.SimpleButton691.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton692
-        '
         Me.SimpleButton692.Location = New System.Drawing.Point(136, 162)
         Me.SimpleButton692.Name = "SimpleButton692"
         Me.SimpleButton692.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton693
-        '
         Me.SimpleButton693.Location = New System.Drawing.Point(262, 162)
         Me.SimpleButton693.Name = "SimpleButton693"
         Me.SimpleButton693.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton694
-        '
         Me.SimpleButton694.Location = New System.Drawing.Point(388, 162)
         Me.SimpleButton694.Name = "SimpleButton694"
         Me.SimpleButton694.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton695
-        '
         Me.SimpleButton695.Location = New System.Drawing.Point(514, 162)
         Me.SimpleButton695.Name = "SimpleButton695"
         Me.SimpleButton695.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton696
-        '
         Me.SimpleButton696.Location = New System.Drawing.Point(640, 162)
         Me.SimpleButton696.Name = "SimpleButton696"
         Me.SimpleButton696.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton697
-        '
         Me.SimpleButton697.Location = New System.Drawing.Point(10, 238)
         Me.SimpleButton697.Name = "SimpleButton697"
         Me.SimpleButton697.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton698
-        '
         Me.SimpleButton698.Location = New System.Drawing.Point(136, 238)
         Me.SimpleButton698.Name = "SimpleButton698"
         Me.SimpleButton698.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton699
-        '
         Me.SimpleButton699.Location = New System.Drawing.Point(262, 238)
         Me.SimpleButton699.Name = "SimpleButton699"
         Me.SimpleButton699.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton700
-        '
         Me.SimpleButton700.Location = New System.Drawing.Point(388, 238)
         Me.SimpleButton700.Name = "SimpleButton700"
         Me.SimpleButton700.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton701
-        '
         Me.SimpleButton701.Location = New System.Drawing.Point(514, 238)
         Me.SimpleButton701.Name = "SimpleButton701"
         Me.SimpleButton701.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton702
-        '
         Me.SimpleButton702.Location = New System.Drawing.Point(640, 238)
         Me.SimpleButton702.Name = "SimpleButton702"
         Me.SimpleButton702.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton703
-        '
         Me.SimpleButton703.Location = New System.Drawing.Point(10, 314)
         Me.SimpleButton703.Name = "SimpleButton703"
         Me.SimpleButton703.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton704
-        '
         Me.SimpleButton704.Location = New System.Drawing.Point(136, 314)
         Me.SimpleButton704.Name = "SimpleButton704"
         Me.SimpleButton704.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton705
-        '
         Me.SimpleButton705.Location = New System.Drawing.Point(262, 314)
         Me.SimpleButton705.Name = "SimpleButton705"
         Me.SimpleButton705.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton706
-        '
         Me.SimpleButton706.Location = New System.Drawing.Point(388, 314)
         Me.SimpleButton706.Name = "SimpleButton706"
         Me.SimpleButton706.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton707
-        '
         Me.SimpleButton707.Location = New System.Drawing.Point(514, 314)
         Me.SimpleButton707.Name = "SimpleButton707"
         Me.SimpleButton707.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton708
-        '
         Me.SimpleButton708.Location = New System.Drawing.Point(640, 314)
         Me.SimpleButton708.Name = "SimpleButton708"
         Me.SimpleButton708.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton709
-        '
         Me.SimpleButton709.Location = New System.Drawing.Point(10, 390)
         Me.SimpleButton709.Name = "SimpleButton709"
         Me.SimpleButton709.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton710
-        '
         Me.SimpleButton710.Location = New System.Drawing.Point(136, 390)
         Me.SimpleButton710.Name = "SimpleButton710"
         Me.SimpleButton710.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton711
-        '
         Me.SimpleButton711.Location = New System.Drawing.Point(262, 390)
         Me.SimpleButton711.Name = "SimpleButton711"
         Me.SimpleButton711.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton712
-        '
         Me.SimpleButton712.Location = New System.Drawing.Point(388, 390)
         Me.SimpleButton712.Name = "SimpleButton712"
         Me.SimpleButton712.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton713
-        '
         Me.SimpleButton713.Location = New System.Drawing.Point(514, 390)
         Me.SimpleButton713.Name = "SimpleButton713"
         Me.SimpleButton713.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton714
-        '
         Me.SimpleButton714.Location = New System.Drawing.Point(640, 390)
         Me.SimpleButton714.Name = "SimpleButton714"
         Me.SimpleButton714.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton715
-        '
         Me.SimpleButton715.Location = New System.Drawing.Point(10, 466)
         Me.SimpleButton715.Name = "SimpleButton715"
         Me.SimpleButton715.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton716
-        '
         Me.SimpleButton716.Location = New System.Drawing.Point(136, 466)
         Me.SimpleButton716.Name = "SimpleButton716"
         Me.SimpleButton716.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton717
-        '
         Me.SimpleButton717.Location = New System.Drawing.Point(262, 466)
         Me.SimpleButton717.Name = "SimpleButton717"
         Me.SimpleButton717.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton718
-        '
         Me.SimpleButton718.Location = New System.Drawing.Point(388, 466)
         Me.SimpleButton718.Name = "SimpleButton718"
         Me.SimpleButton718.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton719
-        '
         Me.SimpleButton719.Location = New System.Drawing.Point(514, 466)
         Me.SimpleButton719.Name = "SimpleButton719"
         Me.SimpleButton719.Size = New System.Drawing.Size(120, 70)
-        '
-        'SimpleButton720
-        '
         Me.SimpleButton720.Location = New System.Drawing.Point(640, 466)
         Me.SimpleButton720.Name = "SimpleButton720"
         Me.SimpleButton720.Size = New System.Drawing.Size(120, 70)
