@@ -5,6 +5,16 @@ using System.IO;
 
 namespace DevExpress.Utils.Svg
 {
+    /// <summary>Lets a form's .resx hold an SvgImage as its bytes.</summary>
+    public class SvgImageConverter : System.ComponentModel.TypeConverter
+    {
+        public override bool CanConvertFrom(System.ComponentModel.ITypeDescriptorContext context, Type sourceType)
+            => sourceType == typeof(byte[]) || base.CanConvertFrom(context, sourceType);
+        public override object ConvertFrom(System.ComponentModel.ITypeDescriptorContext context, System.Globalization.CultureInfo culture, object value)
+            => value is byte[] bytes ? new SvgImage(bytes) : base.ConvertFrom(context, culture, value);
+    }
+
+    [System.ComponentModel.TypeConverter(typeof(SvgImageConverter))]
     public class SvgImage
     {
         private readonly byte[] data;
