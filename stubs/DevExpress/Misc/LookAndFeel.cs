@@ -13,18 +13,12 @@ namespace DevExpress.LookAndFeel
         public static UserLookAndFeel Default { get; } = new UserLookAndFeel();
         public string SkinName { get => skinName; set { if (skinName == value) return; skinName = value ?? ""; OnStyleChanged(); } }
         public bool UseDefaultLookAndFeel { get; set; } = true;
-        public bool UseWindowsXPTheme { get; set; }
         public LookAndFeelStyle Style { get; set; } = LookAndFeelStyle.Skin;
-        public Color SkinMaskColor { get; set; }
-        public Color SkinMaskColor2 { get; set; }
         public string ActiveSkinName => UseDefaultLookAndFeel && this != Default ? Default.ActiveSkinName : skinName;
         public string ActiveSvgPaletteName { get; set; } = "";
         public event EventHandler StyleChanged;
         public void SetSkinStyle(string name) => SkinName = name;
         public void SetSkinStyle(string name, string paletteName) { ActiveSvgPaletteName = paletteName ?? ""; SkinName = name; }
-        public void SetDefaultStyle() => SkinName = "";
-        public void Reset() => SetDefaultStyle();
-        public UserLookAndFeel ActiveLookAndFeel => UseDefaultLookAndFeel && this != Default ? Default : this;
         protected void OnStyleChanged() => StyleChanged?.Invoke(this, EventArgs.Empty);
         public static void ForceCompactUIMode(bool force, bool updateOpenForms = false) => CompactUIMode = force;
         public static bool CompactUIMode { get; private set; }
@@ -96,10 +90,4 @@ namespace DevExpress.Skins
         public static Skin GetSkin(ISkinProvider provider) => new Skin { Name = provider?.SkinName };
     }
 
-    public static class SkinManager
-    {
-        public static void EnableFormSkins() { }
-        public static void EnableMdiFormSkins() { }
-        public static bool AllowFormSkins => false;
-    }
 }

@@ -22,10 +22,8 @@ namespace DevExpress.XtraWaitForm
         public bool ShowDescription { get => description.Visible; set => description.Visible = value; }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public AppearanceObject AppearanceCaption { get; } = new AppearanceObject();
-        public AppearanceObject AppearanceDescription { get; } = new AppearanceObject();
         public LookAndFeel.UserLookAndFeel LookAndFeel { get; } = new LookAndFeel.UserLookAndFeel();
         public ContentAlignment ContentAlignment { get; set; }
-        public int AnimationSpeed { get; set; }
         public bool AutoHeight { get; set; }
         protected override void OnHandleCreated(EventArgs e)
         {
@@ -59,7 +57,6 @@ namespace DevExpress.XtraWaitForm
 
 namespace DevExpress.XtraSplashScreen
 {
-    public enum SplashFormStartPosition { Default, Manual }
     public enum ParentFormState { Locked, Unlocked }
 
     public class SplashScreen : XtraEditors.XtraForm
@@ -126,7 +123,6 @@ namespace DevExpress.XtraSplashScreen
         public SplashScreenManager(Form parentForm, Type splashFormType, bool useFadeIn, bool useFadeOut) { ParentForm = parentForm; SplashFormType = splashFormType; }
         public Form ParentForm { get; set; }
         public Type SplashFormType { get; set; }
-        public object ActiveSplashFormTypeInfo { get; set; }
 
         public static void ShowDefaultWaitForm() => ShowDefaultWaitForm(null, null);
         public static void ShowDefaultWaitForm(string caption, string description) => ShowDefaultWaitForm(null, true, true, caption, description);
@@ -167,11 +163,8 @@ namespace DevExpress.XtraSplashScreen
         }
         public static void CloseForm(bool throwExceptionIfAlreadyClosed, int closingDelay, Form parentForm) => CloseForm(throwExceptionIfAlreadyClosed);
 
-        public void ShowWaitForm() => ShowDefaultWaitForm(ParentForm, true, true, null, null);
-        public void CloseWaitForm() => CloseForm(false);
         public void SetWaitFormCaption(string caption) => (current as XtraWaitForm.WaitForm)?.SetCaption(caption);
         public void SetWaitFormDescription(string description) => (current as XtraWaitForm.WaitForm)?.SetDescription(description);
-        public void SendCommand(Enum cmd, object arg) { (current as XtraWaitForm.WaitForm)?.ProcessCommand(cmd, arg); (current as SplashScreen)?.ProcessCommand(cmd, arg); }
 
         /// <summary>Covers the owner with a plain borderless form that follows its bounds until closed.</summary>
         public static IOverlaySplashScreenHandle ShowOverlayForm(Control owner) => ShowOverlayForm(owner, new OverlayWindowOptions());

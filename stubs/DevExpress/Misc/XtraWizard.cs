@@ -52,7 +52,6 @@ namespace DevExpress.XtraWizard
         public AppearanceObject AeroWizardTitle { get; } = new AppearanceObject();
         public AppearanceObject PageTitle { get; } = new AppearanceObject();
         public AppearanceObject Page { get; } = new AppearanceObject();
-        public AppearanceObject ExteriorPage { get; } = new AppearanceObject();
     }
 
     public class WizardControl : Control, ISupportInitialize

@@ -25,7 +25,6 @@ namespace DevExpress.Utils
         public Color BackColor2 { get => backColor2; set => Set(ref backColor2, value); }
         public Color ForeColor { get => foreColor; set { Options.UseForeColor = true; Set(ref foreColor, value); } }
         public Color BorderColor { get => borderColor; set { Options.UseBorderColor = true; Set(ref borderColor, value); } }
-        public LinearGradientMode GradientMode { get => gradientMode; set => Set(ref gradientMode, value); }
         public Image Image { get => image; set { Options.UseImage = true; Set(ref image, value); } }
         public Font Font
         {
@@ -41,8 +40,6 @@ namespace DevExpress.Utils
         public object Clone() { var c = new AppearanceObject(); c.Assign(this); return c; }
         private static Font Control_DefaultFont => System.Windows.Forms.Control.DefaultFont;
         public Font GetFont() => Font;
-        public Color GetForeColor() => ForeColor;
-        public Color GetBackColor() => BackColor;
         public Brush GetBackBrush(Drawing.GraphicsCache cache) => cache.GetSolidBrush(BackColor.IsEmpty ? SystemColors.Window : BackColor);
         public Brush GetForeBrush(Drawing.GraphicsCache cache) => cache.GetSolidBrush(ForeColor.IsEmpty ? SystemColors.WindowText : ForeColor);
         /// <summary>Draws text in the bounds with these colours, font and alignment.</summary>

@@ -28,9 +28,7 @@ namespace DevExpress.Utils
         private readonly List<string> keys = new List<string>();
         public new void Add(Image image) { base.Add(image); keys.Add(""); }
         public void Add(Image image, string name) { base.Add(image); keys.Add(name ?? ""); }
-        public void SetKeyName(int index, string name) { while (keys.Count <= index) keys.Add(""); keys[index] = name; }
         public Image this[string name] { get { int i = keys.IndexOf(name); return i < 0 ? null : this[i]; } }
-        public Image[] InnerImages => ToArray();
         public IList<string> Keys => keys;
     }
 

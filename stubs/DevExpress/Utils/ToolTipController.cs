@@ -12,20 +12,16 @@ namespace DevExpress.Utils
         private readonly ToolTip tip = new ToolTip();
         public ToolTipController() { }
         public ToolTipController(IContainer container) { container?.Add(this); }
-        public static ToolTipController DefaultController { get; } = new ToolTipController();
         public int InitialDelay { get => tip.InitialDelay; set => tip.InitialDelay = value; }
         public int AutoPopDelay { get => tip.AutoPopDelay; set => tip.AutoPopDelay = value; }
         public int ReshowDelay { get => tip.ReshowDelay; set => tip.ReshowDelay = value; }
         public bool Active { get => tip.Active; set => tip.Active = value; }
         public bool AllowHtmlText { get; set; }
         public bool Rounded { get; set; }
-        public bool ShowBeak { get; set; }
         public ToolTipType ToolTipType { get; set; }
         public ToolTipIconType IconType { get; set; }
         public ToolTipLocation ToolTipLocation { get; set; }
-        public bool KeepWhileHovered { get; set; }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
-        public AppearanceObject AppearanceTitle { get; } = new AppearanceObject();
         public event ToolTipControllerGetActiveObjectInfoEventHandler GetActiveObjectInfo;
         public event ToolTipControllerBeforeShowEventHandler BeforeShow;
 
@@ -56,8 +52,6 @@ namespace DevExpress.Utils
         public void HideHint() { foreach (Form f in Application.OpenForms) tip.Hide(f); }
         public void SetToolTip(Control control, string text) => tip.SetToolTip(control, text);
         public string GetToolTip(Control control) => tip.GetToolTip(control);
-        public void SetSuperTip(Control control, SuperToolTip superTip) => tip.SetToolTip(control, superTip?.ToString());
-        public void SetTitle(Control control, string title) { }
         protected override void Dispose(bool disposing) { if (disposing) tip.Dispose(); base.Dispose(disposing); }
     }
 
@@ -87,9 +81,7 @@ namespace DevExpress.Utils
         public SuperToolTip SuperTip { get; set; }
         public ToolTipType ToolTipType { get; set; }
         public bool Interval { get; set; }
-        public Point ToolTipPosition { get; set; }
         public ToolTipLocation ToolTipLocation { get; set; }
-        public bool ImmediateToolTip { get; set; }
         public bool AllowHtmlText { get; set; }
     }
 
@@ -103,7 +95,6 @@ namespace DevExpress.Utils
         public ToolTipLocation ToolTipLocation { get; set; }
         public bool AllowHtmlText { get; set; }
         public bool Rounded { get; set; }
-        public bool ShowBeak { get; set; }
         public object SelectedObject { get; set; }
         public Control SelectedControl { get; set; }
     }
@@ -127,7 +118,6 @@ namespace DevExpress.Utils
         public ToolTipItem Title { get; } = new ToolTipTitleItem();
         public ToolTipItem Contents { get; } = new ToolTipItem();
         public ToolTipItem Footer { get; } = new ToolTipTitleItem();
-        public bool ShowFooterSeparator { get; set; }
     }
 
     public class BaseToolTipItem { public string Text { get; set; } = ""; }
@@ -137,7 +127,6 @@ namespace DevExpress.Utils
         public Image Image { get; set; }
         public Svg.SvgImage SvgImage { get; set; }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
-        public int LeftIndent { get; set; }
     }
     public class ToolTipTitleItem : ToolTipItem { }
     public class ToolTipSeparatorItem : ToolTipItem { }
@@ -145,7 +134,5 @@ namespace DevExpress.Utils
     public class ToolTipItemCollection : List<BaseToolTipItem>
     {
         public ToolTipItem Add(string text) { var i = new ToolTipItem { Text = text }; Add(i); return i; }
-        public ToolTipTitleItem AddTitle(string text) { var i = new ToolTipTitleItem { Text = text }; Add(i); return i; }
-        public ToolTipSeparatorItem AddSeparator() { var i = new ToolTipSeparatorItem(); Add(i); return i; }
     }
 }

@@ -52,7 +52,6 @@ namespace DevExpress.XtraEditors
         protected virtual Control AppearanceTarget => this;
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
         public RepositoryItem Properties => properties;
-        public virtual string EditorTypeName => GetType().Name;
 
         public event EventHandler EditValueChanged;
         public event ChangingEventHandler EditValueChanging;
@@ -65,11 +64,9 @@ namespace DevExpress.XtraEditors
         public object OldEditValue { get; private set; }
         public bool IsModified { get; set; }
         public bool EnterMoveNextControl { get; set; }
-        public bool InplaceType { get; set; }
         public string ErrorText { get; set; }
         public bool IsEditorActive => Focused || ContainsFocus;
         public bool ReadOnly { get => Properties.ReadOnly; set => Properties.ReadOnly = value; }
-        public virtual bool EditorContainsFocus => ContainsFocus;
 
         [Bindable(true)]
         public virtual object EditValue { get => editValue; set => SetEditValue(value); }
@@ -145,7 +142,6 @@ namespace DevExpress.XtraEditors
         public virtual void Reset() => EditValue = null;
         public virtual void SelectAll() { }
         public virtual bool DoValidate() { var e = new CancelEventArgs(); OnValidating(e); if (!e.Cancel) OnValidated(EventArgs.Empty); return !e.Cancel; }
-        public virtual void SendKey(Keys key) { }
         public virtual void ShowPopup() { }
         public virtual void ClosePopup() { }
         public void RefreshEditValue() => RefreshDisplay();

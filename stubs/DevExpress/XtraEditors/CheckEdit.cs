@@ -14,9 +14,7 @@ namespace DevExpress.XtraEditors.Repository
         public string Caption { get => caption; set { caption = value ?? ""; OnPropertiesChanged(); } }
         public bool AutoWidth { get; set; }
         public HorzAlignment GlyphAlignment { get; set; }
-        public HorzAlignment GlyphVAlignment { get; set; }
         public object ContentAlignment { get; set; }
-        public bool FullFocusRect { get; set; }
     }
 
     public class RepositoryItemCheckEdit : BaseRepositoryItemCheckEdit
@@ -25,14 +23,11 @@ namespace DevExpress.XtraEditors.Repository
         public object ValueUnchecked { get; set; } = false;
         public object ValueGrayed { get; set; }
         public bool AllowGrayed { get; set; }
-        public CheckStyles CheckStyle { get; set; }
         public StyleIndeterminate NullStyle { get; set; }
-        public int RadioGroupIndex { get; set; } = -1;
         public CheckBoxOptions CheckBoxOptions { get; } = new CheckBoxOptions();
         public ImageOptions ImageOptions { get; } = new ImageOptions();
         public event EventHandler CheckedChanged;
         public event EventHandler CheckStateChanged;
-        public event ChangingEventHandler QueryCheckStateByValue;
         internal void RaiseCheckedChanged(object sender) { CheckedChanged?.Invoke(sender, EventArgs.Empty); CheckStateChanged?.Invoke(sender, EventArgs.Empty); }
         public override BaseEdit CreateEditor() => new CheckEdit();
         public override string GetDisplayText(FormatInfo format, object editValue) => Equals(editValue, ValueChecked) ? "Checked" : "Unchecked";

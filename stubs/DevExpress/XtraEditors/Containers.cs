@@ -90,8 +90,6 @@ namespace DevExpress.XtraEditors
     {
         public object Client { get; set; }
         public bool ShowClearButton { get; set; } = true;
-        public bool ShowSearchButton { get; set; } = true;
-        public bool ShowMRUButton { get; set; }
         public int FindDelay { get; set; } = 1000;
         public Color NullValuePromptForeColor { get; set; }
         public override BaseEdit CreateEditor() => new SearchControl();
@@ -104,7 +102,6 @@ namespace DevExpress.XtraEditors
         public new RepositoryItemSearchControl Properties => (RepositoryItemSearchControl)base.Properties;
         public object Client { get => Properties.Client; set => Properties.Client = value; }
         public void ClearFilter() => EditValue = null;
-        public void SetFilter(string text) => Text = text;
     }
 
     /// <summary>Draws its SVG image as blank (the bytes stay on the image).</summary>
@@ -128,9 +125,6 @@ namespace DevExpress.XtraEditors
         public Controls.BorderStyles BorderStyle { get; set; }
         public HorzAlignment HorizontalAlignment { get; set; }
         public VertAlignment VerticalAlignment { get; set; }
-        public HorzAlignment HorizontalTextAlignment { get; set; }
-        public VertAlignment VerticalTextAlignment { get; set; }
-        public byte[] BinaryData { get; set; }
         protected override void OnPaint(PaintEventArgs e)
         {
             base.OnPaint(e);

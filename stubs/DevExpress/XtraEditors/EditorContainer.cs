@@ -10,7 +10,6 @@ namespace DevExpress.XtraEditors.Container
     public class EditorContainer : Control, ISupportInitialize
     {
         public RepositoryItemCollection RepositoryItems { get; } = new RepositoryItemCollection();
-        public object ExternalRepository { get; set; }
         public virtual void BeginInit() { }
         public virtual void EndInit() { }
     }

@@ -34,7 +34,6 @@ namespace DevExpress.XtraEditors
         public LineLocation LineLocation { get; set; }
         public LineOrientation LineOrientation { get; set; }
         public Color LineColor { get; set; }
-        public bool AllowHtmlString { get; set; }
         public new BorderStyles BorderStyle { get; set; }
         public UserLookAndFeel LookAndFeel { get; } = new UserLookAndFeel();
         public IStyleController StyleController { get; set; }

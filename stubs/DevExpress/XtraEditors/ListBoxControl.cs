@@ -98,7 +98,6 @@ namespace DevExpress.XtraEditors
         public CheckedListBoxControl() { CheckOnClick = true; }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public new BorderStyles BorderStyle { get; set; }
-        public CheckStyles CheckStyle { get; set; }
         public bool HotTrackItems { get; set; }
         public int ItemCount => Items.Count;
         public new CheckedListItems Items => new CheckedListItems(this);
@@ -106,10 +105,8 @@ namespace DevExpress.XtraEditors
 
         public object GetItem(int index) => index >= 0 && index < base.Items.Count ? base.Items[index] : null;
         public void CheckAll() { for (int i = 0; i < base.Items.Count; i++) SetItemChecked(i, true); }
-        public void UnCheckAll() { for (int i = 0; i < base.Items.Count; i++) SetItemChecked(i, false); }
         public object GetItemValue(int index) { var i = base.Items[index]; return i is ListBoxItem li ? li.Value : i; }
         public string GetItemText(int index) => GetItemText(base.Items[index]);
-        public IEnumerable<object> CheckedItemValues => CheckedIndices.Cast<int>().Select(GetItemValue);
         public void BeginInit() { }
         public void EndInit() { }
 

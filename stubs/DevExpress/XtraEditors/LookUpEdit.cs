@@ -86,10 +86,6 @@ namespace DevExpress.XtraEditors.Repository
         }
         public object GetDataSourceRowByKeyValue(object keyValue) { int i = GetDataSourceRowIndex(ValueMember, keyValue); return i < 0 ? null : Rows[i]; }
         public object GetDataSourceRowByDisplayValue(object displayValue) { int i = GetDataSourceRowIndex(DisplayMember, displayValue); return i < 0 ? null : Rows[i]; }
-        public object GetDataSourceValue(string fieldName, int rowIndex) { var rows = Rows; return rowIndex >= 0 && rowIndex < rows.Count ? FieldValue(rows[rowIndex], fieldName) : null; }
-        public object GetDataSourceRow(int rowIndex) { var rows = Rows; return rowIndex >= 0 && rowIndex < rows.Count ? rows[rowIndex] : null; }
-        public object GetKeyValueByDisplayValue(object displayValue) => FieldValue(GetDataSourceRowByDisplayValue(displayValue), ValueMember);
-        public object GetDisplayValueByKeyValue(object keyValue) => FieldValue(GetDataSourceRowByKeyValue(keyValue), DisplayMember);
         public void ForceInitialize() { }
 
         public override string GetDisplayText(FormatInfo format, object editValue)
@@ -105,9 +101,6 @@ namespace DevExpress.XtraEditors.Repository
         public RepositoryItemLookUpEdit() { NullText = "[EditValue is null]"; }
         public LookUpColumnInfoCollection Columns { get; } = new LookUpColumnInfoCollection();
         public bool ShowHeader { get; set; } = true;
-        public bool ShowLines { get; set; } = true;
-        public int AutoSearchColumnIndex { get; set; }
-        public bool HeaderClickMode { get; set; }
         public void PopulateColumns()
         {
             Columns.Clear();
@@ -147,10 +140,9 @@ namespace DevExpress.XtraEditors
         public int ItemIndex
         {
             get => Properties.GetDataSourceRowIndex(Properties.ValueMember, EditValue);
-            set => EditValue = RepositoryItemLookUpEditBase.FieldValue(Properties.GetDataSourceRow(value), Properties.ValueMember);
+            set { var rows = Properties.Rows; EditValue = value >= 0 && value < rows.Count ? RepositoryItemLookUpEditBase.FieldValue(rows[value], Properties.ValueMember) : null; }
         }
         public object GetSelectedDataRow() => Properties.GetDataSourceRowByKeyValue(EditValue);
-        public object GetColumnValue(string fieldName) => RepositoryItemLookUpEditBase.FieldValue(GetSelectedDataRow(), fieldName);
 
         protected override Control CreatePopupControl()
         {

@@ -74,7 +74,6 @@ namespace DevExpress.XtraEditors.Repository
     {
         public new ImageComboBoxItemCollection Items { get; } = new ImageComboBoxItemCollection();
         public object SmallImages { get; set; }
-        public object LargeImages { get; set; }
         public HorzAlignment GlyphAlignment { get; set; }
         public override string GetDisplayText(FormatInfo format, object editValue)
         {
@@ -125,7 +124,6 @@ namespace DevExpress.XtraEditors.Repository
         public object View { get => PopupView; set => PopupView = value; }
         public RepositoryItemCollection RepositoryItems { get; } = new RepositoryItemCollection();
         public bool ShowClearButton { get; set; } = true;
-        public bool ShowAddNewButton { get; set; }
         public bool AutoComplete { get; set; }
         public bool ImmediatePopup { get; set; }
     }
@@ -143,7 +141,6 @@ namespace DevExpress.XtraEditors.Repository
         public int Columns { get; set; }
         public RadioGroupItemsLayout ItemsLayout { get; set; }
         public RadioItemHorzAlignment ItemHorzAlignment { get; set; }
-        public bool EnableFocusRect { get; set; }
         public object GlyphAlignment { get; set; }
         public override BaseEdit CreateEditor() => new RadioGroup();
         public override string GetDisplayText(FormatInfo format, object editValue) => Items.FirstOrDefault(i => Equals(i.Value, editValue))?.Description ?? "";
@@ -156,7 +153,6 @@ namespace DevExpress.XtraEditors.Repository
         public bool ShowEditMenuItem { get; set; }
         public bool ShowZoomSubMenu { get; set; }
         public bool ShowCameraMenuItem { get; set; }
-        public CameraMenuItemVisibility ShowCameraMenuItemVisibility { get; set; }
         public bool ShowScrollBars { get; set; }
         public bool AllowZoom { get; set; }
         public bool AllowScrollOnMouseWheel { get; set; }
@@ -165,9 +161,7 @@ namespace DevExpress.XtraEditors.Repository
         public int ZoomPercent { get; set; } = 100;
         public string NullText { get; set; } = "";
         public PictureStoreMode PictureStoreMode { get; set; }
-        public ContentAlignment PictureAlignment { get; set; } = ContentAlignment.MiddleCenter;
         public ImageCollectionImageOptions InitialImageOptions { get; } = new ImageCollectionImageOptions();
-        public ImageCollectionImageOptions ErrorImageOptions { get; } = new ImageCollectionImageOptions();
         public override BaseEdit CreateEditor() => new PictureEdit();
     }
 
@@ -176,7 +170,6 @@ namespace DevExpress.XtraEditors.Repository
         public PictureSizeMode SizeMode { get; set; }
         public bool ShowMenu { get; set; } = true;
         public PictureStoreMode PictureStoreMode { get; set; }
-        public Size PopupFormMinSize2 { get; set; }
         public ImageCollectionImageOptions Images { get; } = new ImageCollectionImageOptions();
     }
 
@@ -186,10 +179,6 @@ namespace DevExpress.XtraEditors.Repository
         public int Maximum { get; set; } = 100;
         public int Step { get; set; } = 10;
         public bool ShowTitle { get; set; }
-        public bool PercentView { get; set; } = true;
-        public object ProgressViewStyle { get; set; }
-        public Color StartColor { get; set; }
-        public Color EndColor { get; set; }
         public override BaseEdit CreateEditor() => new ProgressBarControl();
     }
 
@@ -360,9 +349,6 @@ namespace DevExpress.XtraEditors
         public bool AllowHtmlTextInToolTip { get; set; }
         public void LoadImage() { using (var d = new OpenFileDialog { Filter = "Images|*.png;*.jpg;*.jpeg;*.bmp;*.gif|All|*.*" }) if (d.ShowDialog(FindForm()) == DialogResult.OK) Image = Image.FromFile(d.FileName); }
         public void LoadAsync(string url) { try { EditValue = Image.FromFile(url); } catch (Exception) { } }
-        public void CutImage() { CopyImage(); EditValue = null; }
-        public void CopyImage() { if (Image != null) Clipboard.SetImage(Image); }
-        public void PasteImage() { if (Clipboard.ContainsImage()) Image = Clipboard.GetImage(); }
         protected override void UpdateDisplayText(string text)
         {
             if (EditValue is Image img) box.Image = img;
@@ -385,7 +371,6 @@ namespace DevExpress.XtraEditors
         protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemProgressBar();
         public new RepositoryItemProgressBar Properties => (RepositoryItemProgressBar)base.Properties;
         public int Position { get => EditValue == null || EditValue is DBNull ? 0 : Convert.ToInt32(EditValue); set => EditValue = value; }
-        public void PerformStep() => Position = Math.Min(Properties.Maximum, Position + Properties.Step);
         public void Increment(int value) => Position = Math.Min(Properties.Maximum, Position + value);
         public void Decrement(int value) => Position = Math.Max(Properties.Minimum, Position - value);
         protected override void UpdateDisplayText(string text) { bar.Minimum = Properties.Minimum; bar.Maximum = Math.Max(Properties.Minimum, Properties.Maximum); bar.Value = Math.Max(bar.Minimum, Math.Min(bar.Maximum, Position)); }

@@ -16,9 +16,6 @@ namespace DevExpress.XtraEditors
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public UserLookAndFeel LookAndFeel { get; } = new UserLookAndFeel();
         public IStyleController StyleController { get; set; }
-        public ImageCollectionImageOptions ContentImageOptions { get; } = new ImageCollectionImageOptions();
-        public Image ContentImage { get; set; }
-        public ContentAlignment ContentImageAlignment { get; set; }
         public bool AllowTouchScroll { get; set; }
         /// <summary>NoBorder draws none; any other style draws a single line.</summary>
         public new BorderStyles BorderStyle
@@ -29,8 +26,6 @@ namespace DevExpress.XtraEditors
         public void BeginInit() { }
         public virtual void EndInit() { }
     }
-
-    public enum GroupElementLocation { Default, BeforeText, AfterText }
 
     public class GroupControl : PanelControl
     {
@@ -67,9 +62,6 @@ namespace DevExpress.XtraEditors
             headerButtons.BringToFront();
         }
         public AppearanceObject AppearanceCaption { get; } = new AppearanceObject();
-        public ImageCollectionImageOptions CaptionImageOptions { get; } = new ImageCollectionImageOptions();
-        public Locations CaptionLocation { get; set; }
-        public GroupElementLocation CaptionImageLocation { get; set; }
         public ButtonPanel.BaseButtonCollection CustomHeaderButtons { get; } = new ButtonPanel.BaseButtonCollection();
         public bool ShowCaption { get => showCaption; set { showCaption = value; UpdatePadding(); Invalidate(); } }
         public int CaptionHeight => showCaption ? CaptionFont.Height + 8 : 0;
@@ -109,7 +101,6 @@ namespace DevExpress.XtraEditors
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public UserLookAndFeel LookAndFeel { get; } = new UserLookAndFeel();
         public bool FireScrollEventOnMouseWheel { get; set; }
-        public bool AlwaysScrollActiveControlIntoView { get; set; } = true;
         public bool AllowTouchScroll { get; set; }
         public void BeginInit() { }
         public void EndInit() { }

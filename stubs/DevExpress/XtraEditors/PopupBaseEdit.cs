@@ -16,12 +16,10 @@ namespace DevExpress.XtraEditors
         public event CancelEventHandler QueryPopUp;
         public event EventHandler Popup;
         public event ClosedEventHandler Closed;
-        public event CloseUpEventHandler CloseUp;
 
         protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemPopupBase();
         public new RepositoryItemPopupBase Properties => (RepositoryItemPopupBase)base.Properties;
         public bool IsPopupOpen => dropDown != null && dropDown.Visible;
-        public Control PopupForm => dropDown;
 
         public override void PerformClick(EditorButton button)
         {
@@ -50,11 +48,9 @@ namespace DevExpress.XtraEditors
         }
 
         public override void ClosePopup() { if (IsPopupOpen) dropDown.Close(); }
-        public void CancelPopup() => ClosePopup();
 
         protected virtual void OnPopupClosed(PopupCloseMode mode)
         {
-            CloseUp?.Invoke(this, new CloseUpEventArgs(EditValue, true));
             Closed?.Invoke(this, new ClosedEventArgs(mode));
             Properties.RaiseClosed(this, mode);
         }

@@ -17,7 +17,6 @@ namespace DevExpress.XtraEditors
         public ImageLocation Location { get; set; }
         public ImageAlignToText ImageToTextAlignment { get; set; }
         public int ImageToTextIndent { get; set; } = -1;
-        public bool AllowGlyphSkinning { get; set; }
     }
 
     public class SimpleButton : Button
@@ -34,7 +33,6 @@ namespace DevExpress.XtraEditors
         public DefaultBoolean ShowFocusRectangle { get; set; }
         public bool AllowFocus { get => GetStyle(ControlStyles.Selectable); set { SetStyle(ControlStyles.Selectable, value); TabStop = TabStop && value; } }
         public bool AllowHtmlDraw { get; set; }
-        public bool AutoWidthInLayoutControl { get; set; }
         public UserLookAndFeel LookAndFeel { get; } = new UserLookAndFeel();
         public IStyleController StyleController { get; set; }
         public ToolTipController ToolTipController { get; set; }
@@ -90,7 +88,6 @@ namespace DevExpress.XtraEditors
         public DropDownArrowStyle DropDownArrowStyle { get; set; }
         public bool ActAsDropDown { get; set; }
         public bool ShowArrowButton { get; set; } = true;
-        public bool IsOpened { get; private set; }
         /// <summary>Shows the drop-down menu below the button, if it is a WinForms menu.</summary>
         public void ShowDropDown()
         {
@@ -99,7 +96,6 @@ namespace DevExpress.XtraEditors
             if (DropDownControl is ContextMenuStrip m) m.Show(this, new Point(0, Height));
             else if (DropDownControl is Utils.Menu.DXPopupMenu p) p.ShowPopup(this, new Point(0, Height));
         }
-        public void HideDropDown() { if (DropDownControl is ContextMenuStrip m) m.Close(); }
         protected override void OnClick(EventArgs e)
         {
             if (ActAsDropDown) ShowDropDown(); else base.OnClick(e);

@@ -52,14 +52,10 @@ namespace DevExpress.XtraEditors
         public bool CanUndo => box.CanUndo;
         public override void SelectAll() => box.SelectAll();
         public void Select(int start, int length) => box.Select(start, length);
-        public void DeselectAll() => box.DeselectAll();
-        public void ScrollToCaret() => box.ScrollToCaret();
         public void Copy() => box.Copy();
         public void Cut() => box.Cut();
         public void Paste() => box.Paste();
         public void Undo() => box.Undo();
-        public void AppendText(string text) => box.AppendText(text);
-        public override void SendKey(Keys key) { }
 
         protected override void UpdateDisplayText(string text) { if (!typing && box.Text != text) box.Text = text; }
 

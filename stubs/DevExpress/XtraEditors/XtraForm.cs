@@ -32,13 +32,7 @@ namespace DevExpress.XtraEditors
         public FormAppearance Appearance { get; } = new FormAppearance();
         public bool AllowFormSkin { get; set; } = true;
         public FormBorderEffect FormBorderEffect { get; set; }
-        public Color ActiveGlowColor { get; set; }
-        public Color InactiveGlowColor { get; set; }
-        public DefaultBoolean ShowMdiChildCaptionInParentTitle { get; set; }
-        public bool AllowMdiBar { get; set; }
         public string HtmlText { get; set; }
-        public static bool SuppressDeactivation { get; set; }
-        public static bool ProgressMode { get; set; }
 
         /// <summary>Brings the icon and appearance set on the form to the WinForms form before it shows.</summary>
         protected override void OnHandleCreated(EventArgs e)
@@ -61,11 +55,6 @@ namespace DevExpress.XtraEditors
     public static class WindowsFormsSettings
     {
         public static Font DefaultFont { get; set; } = Control.DefaultFont;
-        public static Font DefaultMenuFont { get; set; } = Control.DefaultFont;
-        public static bool AllowDpiScale { get; set; }
-        public static bool AllowRoundedWindowCorners { get; set; }
         public static void EnableFormSkins() { }
-        public static void SetDPIAware() { }
-        public static void ForceDirectXPaint() { }
     }
 }

@@ -23,7 +23,6 @@ namespace DevExpress.XtraEditors
         public DefaultBoolean AllowHtmlText { get; set; }
         public int Delay { get; set; }
         public bool ShowTimerOnDefaultButton { get; set; }
-        public bool DoNotShowAgainCheckBoxVisible { get; set; }
         public AutoCloseOptions AutoCloseOptions { get; } = new AutoCloseOptions();
         public event EventHandler<XtraMessageShowingArgs> Showing;
         internal void RaiseShowing(XtraMessageShowingArgs e) => Showing?.Invoke(this, e);
@@ -45,7 +44,6 @@ namespace DevExpress.XtraEditors
     public static class XtraMessageBox
     {
         public static bool AllowHtmlText { get; set; }
-        public static bool SmartTextWrap { get; set; }
 
         public static DialogResult Show(string text) => Show(null, text, "", MessageBoxButtons.OK, MessageBoxIcon.None, MessageBoxDefaultButton.Button1);
         public static DialogResult Show(string text, string caption) => Show(null, text, caption, MessageBoxButtons.OK, MessageBoxIcon.None, MessageBoxDefaultButton.Button1);

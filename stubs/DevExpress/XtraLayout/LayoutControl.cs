@@ -108,7 +108,6 @@ namespace DevExpress.XtraLayout
         public AppearanceObject AppearanceItemCaption { get; } = new AppearanceObject();
         public OptionsTableLayoutItem OptionsTableLayoutItem { get; } = new OptionsTableLayoutItem();
         public bool AllowHotTrack { get; set; }
-        public bool AllowHtmlStringInCaption { get; set; }
         public object Tag { get; set; }
         public LayoutGroup Parent { get; internal set; }
         public bool IsDisposed { get; private set; }
@@ -118,7 +117,6 @@ namespace DevExpress.XtraLayout
         public bool IsHidden => !Visible;
         public virtual LayoutControl Owner => Parent?.Owner;
         public void HideToCustomization() { Visibility = LayoutVisibility.Never; }
-        public void RestoreFromCustomization() { Visibility = LayoutVisibility.Always; }
         internal void Changed() { var o = Owner; if (o != null && !o.IsDisposed && !o.Disposing) o.PerformLayout(); }
         public void BeginInit() { }
         public void EndInit() { }
@@ -139,8 +137,6 @@ namespace DevExpress.XtraLayout
             set { control = value; if (value != null && Owner != null && value.Parent != Owner) Owner.Controls.Add(value); Changed(); }
         }
         public VertAlignment ContentVertAlignment { get; set; }
-        public HorzAlignment ContentHorzAlignment { get; set; }
-        public int ControlAlignment { get; set; }
     }
 
     public class SimpleLabelItem : BaseLayoutItem { }
@@ -159,7 +155,6 @@ namespace DevExpress.XtraLayout
         public bool Expanded { get; set; } = true;
         public FlowDirection FlowDirection { get; set; }
         public OptionsTableLayoutGroup OptionsTableLayoutGroup { get; } = new OptionsTableLayoutGroup();
-        public AppearanceObject AppearanceGroup { get; } = new AppearanceObject();
         public override LayoutControl Owner => OwnerControl ?? Parent?.Owner;
 
         public LayoutControlItem AddItem(string text, Control control) { var i = new LayoutControlItem { Text = text }; Items.Add(i); i.Control = control; return i; }
@@ -190,16 +185,12 @@ namespace DevExpress.XtraLayout
 
     public class TabbedControlGroup : LayoutGroup { }
 
-    public class OptionsFocus { public bool EnableAutoTabOrder { get; set; } = true; public bool AllowFocusGroups { get; set; } public bool AllowFocusControlOnLabelClick { get; set; } }
-    public class LayoutOptionsView { public bool RightToLeftMirroringApplied { get; set; } public bool UseDefaultDragAndDropRendering { get; set; } public bool AlwaysScrollActiveControlIntoView { get; set; } public bool UseParentAutoScaleFactor { get; set; } }
+    public class OptionsFocus { public bool EnableAutoTabOrder { get; set; } = true; }
+    public class LayoutOptionsView { public bool RightToLeftMirroringApplied { get; set; } }
     public class LayoutAppearanceCollection
     {
         public AppearanceObject Control { get; } = new AppearanceObject();
-        public AppearanceObject ControlFocused { get; } = new AppearanceObject();
-        public AppearanceObject ControlReadOnly { get; } = new AppearanceObject();
         public AppearanceObject ControlDisabled { get; } = new AppearanceObject();
-        public AppearanceObject DisabledLayoutItem { get; } = new AppearanceObject();
-        public AppearanceObject DisabledLayoutGroupCaption { get; } = new AppearanceObject();
     }
 
     public class LayoutControl : Panel, ISupportInitialize

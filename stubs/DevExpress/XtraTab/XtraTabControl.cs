@@ -12,7 +12,6 @@ using DevExpress.XtraTab.ViewInfo;
 namespace DevExpress.XtraTab
 {
     public enum TabHeaderLocation { Top, Bottom, Left, Right }
-    public enum TabOrientation { Default, Horizontal, Vertical }
     public enum TabPageImagePosition { None, Near, Far, Center }
     public enum ClosePageButtonShowMode { Default, InActiveTabPageHeader, InAllTabPageHeaders, InActiveTabPageHeaderAndOnMouseHover, InAllTabPagesAndTabControlHeader, InTabControlHeader }
     public enum TabButtons { None = 0, Prev = 1, Next = 2, Close = 4, Default = 8 }
@@ -22,8 +21,6 @@ namespace DevExpress.XtraTab
         public AppearanceObject Header { get; } = new AppearanceObject();
         public AppearanceObject HeaderActive { get; } = new AppearanceObject();
         public AppearanceObject HeaderHotTracked { get; } = new AppearanceObject();
-        public AppearanceObject HeaderDisabled { get; } = new AppearanceObject();
-        public AppearanceObject PageClient { get; } = new AppearanceObject();
     }
 
     public class XtraTabPageImageOptions : ImageCollectionImageOptions { }
@@ -110,20 +107,15 @@ namespace DevExpress.XtraTab
         public new AppearanceObject Appearance { get; } = new AppearanceObject();
         public XtraEditors.Controls.BorderStyles BorderStyle { get; set; }
         public XtraEditors.Controls.BorderStyles BorderStylePage { get; set; }
-        public TabHeaderLocation HeaderLocation { get; set; }
-        public TabOrientation HeaderOrientation { get; set; }
         public TabPageImagePosition PageImagePosition { get; set; }
         public DefaultBoolean MultiLine { get => Multiline ? DefaultBoolean.True : DefaultBoolean.Default; set => Multiline = value == DefaultBoolean.True; }
         public ClosePageButtonShowMode ClosePageButtonShowMode { get; set; }
-        public TabButtons HeaderButtons { get; set; }
-        public bool HeaderAutoFill { get; set; }
         public LookAndFeel.UserLookAndFeel LookAndFeel { get; } = new LookAndFeel.UserLookAndFeel();
         public ButtonsPanel.CustomHeaderButtonCollection CustomHeaderButtons { get; } = new ButtonsPanel.CustomHeaderButtonCollection();
         public event TabPageChangedEventHandler SelectedPageChanged;
         public event TabPageChangingEventHandler SelectedPageChanging;
         public event TabHeaderCustomDrawEventHandler CustomDrawTabHeader;
         public event CustomHeaderButtonEventHandler CustomHeaderButtonClick;
-        public event EventHandler CloseButtonClick;
 
         /// <summary>Hiding the header leaves only the page area (the headers are shrunk to nothing).</summary>
         public DefaultBoolean ShowTabHeader

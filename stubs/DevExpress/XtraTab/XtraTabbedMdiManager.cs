@@ -52,12 +52,7 @@ namespace DevExpress.XtraTabbedMdi
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public XtraTab.PageAppearance AppearancePage { get; } = new XtraTab.PageAppearance();
         public XtraTab.ClosePageButtonShowMode ClosePageButtonShowMode { get; set; }
-        public XtraTab.TabHeaderLocation HeaderLocation { get; set; }
-        public XtraTab.TabButtons HeaderButtons { get; set; }
-        public DefaultBoolean ShowHeaderFocus { get; set; }
-        public DefaultBoolean SetNextMdiChildMode { get; set; }
         public DefaultBoolean ShowToolTips { get; set; }
-        public bool UseFormIconAsPageImage { get; set; }
         public event MdiTabPageEventHandler PageAdded;
         public event MdiTabPageEventHandler PageRemoved;
         public event EventHandler SelectedPageChanged;

@@ -8,8 +8,5 @@ namespace DevExpress.Utils.DPI
         public ScaleHelper() : this(1f) { }
         public ScaleHelper(float scaleFactor) { ScaleFactor = scaleFactor; }
         public float ScaleFactor { get; }
-        public int ScaleHorizontal(int value) => (int)(value * ScaleFactor);
-        public int ScaleVertical(int value) => (int)(value * ScaleFactor);
-        public Size ScaleSize(Size size) => new Size(ScaleHorizontal(size.Width), ScaleVertical(size.Height));
     }
 }

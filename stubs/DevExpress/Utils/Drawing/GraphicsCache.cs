@@ -14,8 +14,6 @@ namespace DevExpress.Utils.Drawing
         public GraphicsCache(PaintEventArgs e) : this(e.Graphics) { }
         public Graphics Graphics { get; }
         public Brush GetSolidBrush(Color color) { if (!brushes.TryGetValue(color, out var b)) brushes[color] = b = new SolidBrush(color); return b; }
-        public Pen GetPen(Color color) { if (!pens.TryGetValue(color, out var p)) pens[color] = p = new Pen(color); return p; }
-        public Pen GetPen(Color color, int width) => new Pen(color, width);
         public Font GetFont(Font font, FontStyle style) => new Font(font, style);
         public void FillRectangle(Brush brush, Rectangle r) => Graphics.FillRectangle(brush, r);
         public void FillRectangle(Color color, Rectangle r) => Graphics.FillRectangle(GetSolidBrush(color), r);

@@ -57,8 +57,6 @@ namespace DevExpress.Utils.Layout
         public TablePanelEntityCollection<TablePanelRow> Rows { get; }
         public TablePanelEntityCollection<TablePanelColumn> Columns { get; }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
-        public bool UseSkinIndents { get; set; }
-        public bool ShowGrid { get; set; }
         public void BeginInit() { }
         public void EndInit()
         {
@@ -72,6 +70,5 @@ namespace DevExpress.Utils.Layout
             foreach (var c in Columns) ColumnStyles.Add(new ColumnStyle(c.SizeType, c.Value));
             RowCount = Math.Max(1, Rows.Count); ColumnCount = Math.Max(1, Columns.Count);
         }
-        public void SetCell(Control control, int row, int column) { SetRow(control, row); SetColumn(control, column); }
     }
 }

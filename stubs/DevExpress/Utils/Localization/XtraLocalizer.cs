@@ -25,7 +25,6 @@ namespace DevExpress.XtraEditors.Controls
     {
         private static Utils.Localization.XtraLocalizer<StringId> active = new Localizer();
         public static Utils.Localization.XtraLocalizer<StringId> Active { get => active; set => active = value ?? new Localizer(); }
-        public static Utils.Localization.XtraLocalizer<StringId> CreateDefaultLocalizer() => new Localizer();
     }
 }
 
@@ -37,5 +36,4 @@ namespace DevExpress.Utils
         public string PreviousVersion { get; }
         public bool Allow { get; set; } = true;
     }
-    public delegate void LayoutAllowEventHandler(object sender, LayoutAllowEventArgs e);
 }

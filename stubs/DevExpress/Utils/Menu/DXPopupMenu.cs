@@ -27,10 +27,8 @@ namespace DevExpress.Utils.Menu
         public DXMenuItemImageOptions ImageOptions { get; } = new DXMenuItemImageOptions();
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public Keys Shortcut { get; set; }
-        public string SuperTipText { get; set; }
         public SuperToolTip SuperTip { get; set; }
         public event EventHandler Click;
-        public void GenerateClickEvent() => OnClick();
         protected virtual void OnClick() => Click?.Invoke(this, EventArgs.Empty);
 
         internal virtual ToolStripItem ToToolStrip()
@@ -78,13 +76,12 @@ namespace DevExpress.Utils.Menu
         public DXPopupMenu(DPI.ScaleHelper scaleHelper) { }
         public DXPopupMenu(EventHandler beforePopup) { if (beforePopup != null) BeforePopup += beforePopup; }
         public MenuViewType MenuViewType { get; set; }
-        public bool IsRightToLeft { get; set; }
         public event EventHandler CloseUp;
 
         /// <summary>Shows the items as a WinForms context menu at a point of a control.</summary>
         public void ShowPopup(Control control, Point point)
         {
-            var menu = new ContextMenuStrip { RightToLeft = IsRightToLeft || control?.RightToLeft == RightToLeft.Yes ? RightToLeft.Yes : RightToLeft.No };
+            var menu = new ContextMenuStrip { RightToLeft = control?.RightToLeft == RightToLeft.Yes ? RightToLeft.Yes : RightToLeft.No };
             foreach (ToolStripItem i in ((ToolStripMenuItem)ToToolStrip()).DropDownItems.Cast()) menu.Items.Add(i);
             menu.Closed += (s, e) => CloseUp?.Invoke(this, EventArgs.Empty);
             if (control != null) menu.Show(control, point); else menu.Show(point);
@@ -108,6 +105,5 @@ namespace DevExpress.Utils.Menu
     public static class MenuManagerHelper
     {
         public static void ShowMenu(DXPopupMenu menu, object lookAndFeel, IDXMenuManager manager, Control control, Point point) => menu?.ShowPopup(control, point);
-        public static IDXMenuManager GetMenuManager(object lookAndFeel) => null;
     }
 }

@@ -14,10 +14,6 @@ namespace DevExpress.Utils.Svg
 
         public static SvgImage FromStream(Stream stream) => new SvgImage(stream);
         public static SvgImage FromFile(string path) => new SvgImage(File.ReadAllBytes(path));
-        public static SvgImage FromResources(string resourceName, System.Reflection.Assembly assembly)
-        {
-            using (var s = assembly.GetManifestResourceStream(resourceName)) return s == null ? null : new SvgImage(s);
-        }
 
         /// <summary>The SVG bytes as given.</summary>
         public byte[] GetBytes() => (byte[])data.Clone();

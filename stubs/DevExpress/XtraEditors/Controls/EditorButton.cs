@@ -33,7 +33,6 @@ namespace DevExpress.XtraEditors.Controls
         public bool Enabled { get => enabled; set { enabled = value; Collection?.NotifyChanged(); } }
         public bool Visible { get => visible; set { visible = value; Collection?.NotifyChanged(); } }
         public bool IsLeft { get; set; }
-        public bool IsDefaultButton { get; set; }
         public object Tag { get; set; }
         public string ToolTip { get; set; } = "";
         public SuperToolTip SuperTip { get; set; }
@@ -58,7 +57,6 @@ namespace DevExpress.XtraEditors.Controls
         public event EventHandler CollectionChanged;
         public void AddRange(EditorButton[] buttons) { foreach (var b in buttons) Add(b); }
         public EditorButton this[string caption] { get { foreach (var b in this) if (b.Caption == caption) return b; return null; } }
-        public EditorButton VisibleButton(int index) { int i = 0; foreach (var b in this) if (b.Visible && i++ == index) return b; return null; }
         public int VisibleCount { get { int n = 0; foreach (var b in this) if (b.Visible) n++; return n; } }
         public void Assign(EditorButtonCollection other) { Clear(); foreach (var b in other) Add(b); }
         protected override void InsertItem(int index, EditorButton item) { base.InsertItem(index, item); item.Collection = this; Changed(); }

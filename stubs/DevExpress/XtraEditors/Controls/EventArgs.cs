@@ -16,7 +16,6 @@ namespace DevExpress.XtraEditors.Controls
         public BeforeShowMenuEventArgs(Utils.Menu.DXPopupMenu menu, System.Drawing.Point location) { Menu = menu; Location = location; }
         public Utils.Menu.DXPopupMenu Menu { get; }
         public System.Drawing.Point Location { get; }
-        public bool RestoreMenu { get; set; }
     }
     public delegate void BeforeShowMenuEventHandler(object sender, BeforeShowMenuEventArgs e);
 
@@ -51,15 +50,6 @@ namespace DevExpress.XtraEditors.Controls
         public PopupCloseMode CloseMode { get; }
     }
     public delegate void ClosedEventHandler(object sender, ClosedEventArgs e);
-
-    public class CloseUpEventArgs : EventArgs
-    {
-        public CloseUpEventArgs(object value, bool acceptValue) { Value = value; AcceptValue = acceptValue; }
-        public object Value { get; set; }
-        public bool AcceptValue { get; set; }
-        public PopupCloseMode CloseMode { get; set; }
-    }
-    public delegate void CloseUpEventHandler(object sender, CloseUpEventArgs e);
 
     public class InvalidValueExceptionEventArgs : EventArgs
     {

@@ -14,8 +14,6 @@ namespace DevExpress.XtraEditors.Mask
         public bool UseMaskAsDisplayFormat { get; set; }
         public CultureInfo Culture { get; set; }
         public bool IgnoreMaskBlank { get; set; } = true;
-        public bool SaveLiteral { get; set; } = true;
-        public bool ShowPlaceHolders { get; set; } = true;
         public char PlaceHolder { get; set; } = '_';
         public bool BeepOnError { get; set; }
         public AutoCompleteType AutoComplete { get; set; }
@@ -26,7 +24,6 @@ namespace DevExpress.XtraEditors.Mask
     public class MaskSettings
     {
         private readonly Dictionary<string, object> values = new Dictionary<string, object>();
-        public string MaskExpression { get => Get<string>("mask"); set => Set("mask", value); }
         public string MaskManagerType { get; set; }
         public void Set(string name, object value) => values[name] = value;
         public T Get<T>(string name) => values.TryGetValue(name, out var v) && v is T t ? t : default(T);

@@ -16,7 +16,6 @@ namespace DevExpress.XtraEditors.Repository
         public object Tag { get; set; }
         public BaseEdit OwnerEdit { get; internal set; }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
-        public AppearanceObject AppearanceFocused { get; } = new AppearanceObject();
         public AppearanceObject AppearanceDisabled { get; } = new AppearanceObject();
         public AppearanceObject AppearanceReadOnly { get; } = new AppearanceObject();
         public bool AutoHeight { get; set; } = true;
@@ -32,7 +31,6 @@ namespace DevExpress.XtraEditors.Repository
         public int EditValueChangedDelay { get; set; }
         public DefaultBoolean AllowHtmlDraw { get; set; }
         public ExportMode ExportMode { get; set; }
-        public virtual string EditorTypeName => GetType().Name.Replace("RepositoryItem", "");
 
         public RepositoryItem() { Appearance.Changed += (s, e) => OnPropertiesChanged(); }
         public event EventHandler PropertiesChanged;
@@ -117,8 +115,6 @@ namespace DevExpress.XtraEditors.Repository
         public bool ShowNullValuePromptWhenFocused { get; set; }
         public DefaultBoolean AllowNullInput { get; set; }
         public bool BeepOnError { get; set; }
-        public bool HideSelection { get; set; } = true;
-        public bool ValidateOnEnterKey { get; set; }
         public HorzAlignment TextAlignment { get => Appearance.TextOptions.HAlignment; set => Appearance.TextOptions.HAlignment = value; }
         public bool UseMaskAsDisplayFormat { get => Mask.UseMaskAsDisplayFormat; set => Mask.UseMaskAsDisplayFormat = value; }
         public string EditMask { get => Mask.EditMask; set => Mask.EditMask = value; }
@@ -148,7 +144,6 @@ namespace DevExpress.XtraEditors.Repository
         public ScrollBars ScrollBars { get => scrollBars; set { scrollBars = value; OnPropertiesChanged(); } }
         public bool AcceptsReturn { get; set; } = true;
         public bool AcceptsTab { get; set; }
-        public int LinesCount { get; set; }
         public override BaseEdit CreateEditor() => new MemoEdit();
     }
 
@@ -175,17 +170,14 @@ namespace DevExpress.XtraEditors.Repository
         public AppearanceObject AppearanceDropDown { get; } = new AppearanceObject();
         public Size PopupFormSize { get; set; }
         public Size PopupFormMinSize { get; set; }
-        public bool ShowPopupShadow { get; set; } = true;
-        public bool CloseOnOuterMouseClick { get; set; } = true;
         public bool ShowDropDown { get; set; } = true;
         public PopupSizeable PopupSizeable { get; set; }
         public event CancelEventHandler QueryPopUp;
         public event EventHandler Popup;
         public event ClosedEventHandler Closed;
-        public event CloseUpEventHandler CloseUp;
         internal bool RaiseQueryPopUp(object sender) { var e = new CancelEventArgs(); QueryPopUp?.Invoke(sender, e); return !e.Cancel; }
         internal void RaisePopup(object sender) => Popup?.Invoke(sender, EventArgs.Empty);
-        internal void RaiseClosed(object sender, PopupCloseMode mode) { CloseUp?.Invoke(sender, new CloseUpEventArgs(null, mode == PopupCloseMode.Normal)); Closed?.Invoke(sender, new ClosedEventArgs(mode)); }
+        internal void RaiseClosed(object sender, PopupCloseMode mode) => Closed?.Invoke(sender, new ClosedEventArgs(mode));
     }
 
     public enum PopupSizeable { Default, True, False }
@@ -194,11 +186,9 @@ namespace DevExpress.XtraEditors.Repository
     {
         public ComboBoxItemCollection Items { get; } = new ComboBoxItemCollection();
         public int DropDownRows { get; set; } = 7;
-        public int DropDownItemHeight { get; set; }
         public bool AutoComplete { get; set; } = true;
         public bool ImmediatePopup { get; set; }
         public bool CaseSensitiveSearch { get; set; }
-        public bool UseCtrlScroll { get; set; }
         public bool Sorted { get; set; }
         public event EventHandler SelectedIndexChanged;
         public event EventHandler SelectedValueChanged;
@@ -217,16 +207,12 @@ namespace DevExpress.XtraEditors.Repository
         public DefaultBoolean CalendarTimeEditing { get; set; }
         public DateTime MinValue { get; set; } = DateTime.MinValue;
         public DateTime MaxValue { get; set; } = DateTime.MaxValue;
-        public DateTime NullDate { get; set; } = DateTime.MinValue;
-        public bool ShowClear { get; set; } = true;
-        public bool ShowToday { get; set; } = true;
         public override BaseEdit CreateEditor() => new DateEdit();
     }
 
     public class RepositoryItemTimeEdit : RepositoryItemButtonEdit
     {
         public RepositoryItemTimeEdit() { DisplayFormat.FormatType = FormatType.DateTime; DisplayFormat.FormatString = "T"; }
-        public string TimeEditStyle { get; set; }
         public override BaseEdit CreateEditor() => new TimeEdit();
     }
 
@@ -243,13 +229,9 @@ namespace DevExpress.XtraEditors.Repository
         public decimal MaxValue { get; set; }
         public decimal Increment { get; set; } = 1;
         public bool IsFloatValue { get; set; } = true;
-        public bool AllowMouseWheel { get; set; } = true;
-        public SpinStyles SpinStyle { get; set; }
         public event EventHandler SelectedIndexChanged;
         public override BaseEdit CreateEditor() => new SpinEdit();
     }
-
-    public enum SpinStyles { Vertical, Horizontal }
 }
 
 namespace DevExpress.XtraEditors.Repository
