@@ -36,4 +36,5 @@ namespace DevExpress.Utils
         public string PreviousVersion { get; }
         public bool Allow { get; set; } = true;
     }
+    public delegate void LayoutAllowEventHandler(object sender, LayoutAllowEventArgs e);
 }
