@@ -2,7 +2,7 @@ Imports DevExpress.XtraReports
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Class RptShiftThermalClose
-    Inherits XtraReports.UI.XtraReport
+    Inherits DevExpress.XtraReports.UI.XtraReport
 
     'XtraReport overrides dispose method to clean up component list.
     <System.Diagnostics.DebuggerNonUserCode()>
