@@ -565,7 +565,7 @@ Partial Class FrmInfo
         'FrmInfo
         '
         Me.Font = New System.Drawing.Font("Segoe UI", 9.0!)
-        Me.AutoScaleDimensions = New Drawing.SizeF(7.0!, 15.0!)
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(7.0!, 15.0!)
         Me.AutoScaleMode = AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(960, 548)
         Me.MinimumSize = New Size(716, 545)

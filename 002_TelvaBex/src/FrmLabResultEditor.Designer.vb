@@ -159,7 +159,7 @@ Partial Class FrmLabResultEditor
         '
         Me.PatientLabel.Name = "PatientLabel"
         Me.PatientLabel.Text = "المريض"
-        Me.PatientLabel.Appearance.Font = New Drawing.Font("Segoe UI", 11.0!, Drawing.FontStyle.Bold)
+        Me.PatientLabel.Appearance.Font = New System.Drawing.Font("Segoe UI", 11.0!, System.Drawing.FontStyle.Bold)
         Me.PatientLabel.Appearance.Options.UseFont = True
         Me.PatientLabel.Appearance.TextOptions.VAlignment = VertAlignment.Center
         Me.PatientLabel.AutoSizeMode = LabelAutoSizeMode.Horizontal
@@ -171,7 +171,7 @@ Partial Class FrmLabResultEditor
         '
         Me.TemplateLabel.Name = "TemplateLabel"
         Me.TemplateLabel.Text = "نتيجة التحليل"
-        Me.TemplateLabel.Appearance.Font = New Drawing.Font("Segoe UI", 10.0!, Drawing.FontStyle.Bold)
+        Me.TemplateLabel.Appearance.Font = New System.Drawing.Font("Segoe UI", 10.0!, System.Drawing.FontStyle.Bold)
         Me.TemplateLabel.Appearance.Options.UseFont = True
         Me.TemplateLabel.Appearance.TextOptions.VAlignment = VertAlignment.Center
         Me.TemplateLabel.AutoSizeMode = LabelAutoSizeMode.Horizontal
@@ -493,8 +493,8 @@ Partial Class FrmLabResultEditor
         Me.ActionsMenu.Items.AddRange(New Windows.Forms.ToolStripItem() {Me.MenuCorrect, Me.MenuRevisions})
         Me.MenuCorrect.Name = "MenuCorrect"
         Me.MenuRevisions.Name = "MenuRevisions"
-        Me.MenuCorrect.Image = New DevExpress.Utils.Svg.SvgBitmap(Me.BtnCorrect.ImageOptions.SvgImage).Render(New Drawing.Size(16, 16), Nothing, DefaultBoolean.False, DefaultBoolean.False)
-        Me.MenuRevisions.Image = New DevExpress.Utils.Svg.SvgBitmap(Me.BtnRevisions.ImageOptions.SvgImage).Render(New Drawing.Size(16, 16), Nothing, DefaultBoolean.False, DefaultBoolean.False)
+        Me.MenuCorrect.Image = New DevExpress.Utils.Svg.SvgBitmap(Me.BtnCorrect.ImageOptions.SvgImage).Render(New System.Drawing.Size(16, 16), Nothing, DefaultBoolean.False, DefaultBoolean.False)
+        Me.MenuRevisions.Image = New DevExpress.Utils.Svg.SvgBitmap(Me.BtnRevisions.ImageOptions.SvgImage).Render(New System.Drawing.Size(16, 16), Nothing, DefaultBoolean.False, DefaultBoolean.False)
         For Each lookup In New LookUpEdit() {Me.ProfileSelector, Me.LotSelector, Me.SpecimenSelector}
             lookup.Properties.Appearance.Options.UseTextOptions = True
             lookup.Properties.Appearance.TextOptions.HAlignment = HorzAlignment.Center
@@ -511,7 +511,7 @@ Partial Class FrmLabResultEditor
         '
         'Form
         '
-        SilaLabChrome.ApplyFormIdentity(Me, "FrmLabResultEditor", "المختبر | نتيجة التحليل", New Drawing.Size(960, 670), New Drawing.Size(790, 540))
+        SilaLabChrome.ApplyFormIdentity(Me, "FrmLabResultEditor", "المختبر | نتيجة التحليل", New System.Drawing.Size(960, 670), New System.Drawing.Size(790, 540))
         Me.Controls.Add(Me.Grid)
         Me.Controls.Add(Me.PreviousPanel)
         Me.Controls.Add(Me.NarrativeEditor)

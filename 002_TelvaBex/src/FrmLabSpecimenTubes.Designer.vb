@@ -239,7 +239,7 @@ Partial Class FrmLabSpecimenTubes
         Me.TubesView.Columns.AddRange(New DevExpress.XtraGrid.Columns.GridColumn() {Me.ColTubeCode, Me.ColTubeType, Me.ColTubeStatus, Me.ColTubeTests, Me.ColTubeCollected, Me.ColTubeReason})
         For Each gridView In {Me.TestsView, Me.TubesView}
             For Each column As DevExpress.XtraGrid.Columns.GridColumn In gridView.Columns
-                For Each appearance In New DevExpress.Utils.AppearanceObject() {column.AppearanceHeader, column.AppearanceCell}
+                For Each appearance As DevExpress.Utils.AppearanceObject In New DevExpress.Utils.AppearanceObject() {column.AppearanceHeader, column.AppearanceCell}
                     appearance.Options.UseTextOptions = True
                     appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
                     appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center

@@ -573,7 +573,7 @@ Partial Class FrmLabTemplateMap
         '
         For Each view In New DevExpress.XtraGrid.Views.Grid.GridView() {Me.DirectoryView, Me.FieldView, Me.TemplateSearchView, Me.ServiceSearchView}
             For Each dataColumn As DevExpress.XtraGrid.Columns.GridColumn In view.Columns
-                For Each appearance In New DevExpress.Utils.AppearanceObject() {dataColumn.AppearanceHeader, dataColumn.AppearanceCell}
+                For Each appearance As DevExpress.Utils.AppearanceObject In New DevExpress.Utils.AppearanceObject() {dataColumn.AppearanceHeader, dataColumn.AppearanceCell}
                     appearance.Options.UseTextOptions = True
                     appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
                     appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center

@@ -89,14 +89,14 @@ Partial Public Class FrmManufacturingDemandPreview
 
     Private Sub BuildReturnTable()
         _returnTable = New DataTable()
-        For Each name In {"ReturnDocumentType", "ReturnFatoraID", "ReturnMovementID", "SourceDocumentType",
+        For Each name As String In {"ReturnDocumentType", "ReturnFatoraID", "ReturnMovementID", "SourceDocumentType",
                           "SourceFatoraID", "SourceMovementID"}
             _returnTable.Columns.Add(name, GetType(Long))
         Next
-        For Each name In {"ReturnQuantity", "SourceQuantity", "Quantity"}
+        For Each name As String In {"ReturnQuantity", "SourceQuantity", "Quantity"}
             _returnTable.Columns.Add(name, GetType(Decimal))
         Next
-        For Each name In {"ReturnDescription", "SourceDescription", "Status"}
+        For Each name As String In {"ReturnDescription", "SourceDescription", "Status"}
             _returnTable.Columns.Add(name, GetType(String))
         Next
         _returnTable.Columns.Add("IsSaved", GetType(Boolean))

@@ -122,7 +122,7 @@ Partial Public Class FrmMarbleEditor
         EnsureTrailingRow(False)
         With GridViewOperations
             ' Rows whose operation cannot be resolved are skipped here.
-            For visible = 0 To .DataRowCount - 1
+            For visible As Integer = 0 To .DataRowCount - 1
                 Dim operation = OperationForRow(.GetDataRow(visible))
                 If operation IsNot Nothing AndAlso operation.ServiceItemID <= 0 Then
                     FocusCell(visible, colServiceName, True)

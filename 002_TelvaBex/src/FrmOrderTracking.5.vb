@@ -423,7 +423,7 @@ Partial Public Class FrmOrderTracking
             appearance.ForeColor = DXSkinColors.ForeColors.Warning
             ' The bold font is built from the cell's current font, or the control default when the
             ' cell has none.
-            appearance.Font = New Drawing.Font(If(appearance.Font, Control.DefaultFont), Drawing.FontStyle.Bold)
+            appearance.Font = New System.Drawing.Font(If(appearance.Font, Control.DefaultFont), System.Drawing.FontStyle.Bold)
         End If
     End Sub
 

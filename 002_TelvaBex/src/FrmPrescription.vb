@@ -854,7 +854,7 @@ Public Class FrmPrescription
     ''' <summary>Opens the editor on the first line still missing a dose, frequency or
     ''' duration; otherwise focus lands on the last line.</summary>
     Private Sub FocusFirstIncompleteLine()
-        For handle = 0 To GridView1.RowCount - 1
+        For handle As Integer = 0 To GridView1.RowCount - 1
             Dim row = GridView1.GetDataRow(handle)
             If row Is Nothing Then Continue For
             Dim target As GridColumn = Nothing
