@@ -51,7 +51,7 @@ Partial Public Class FrmLabDeviceCenter
         e.HighPriority = True
     End Sub
 
-    Private Sub SetStatus(ByVal message As String, ByVal isError As Boolean)
+    Private Sub SetStatus(ByVal message As String, Optional ByVal isError As Boolean = False)
         SilaLabChrome.SetGuidance(StatusLabel, message, If(isError, LabGuidanceKind.Danger, LabGuidanceKind.Information))
         StatusLabel.ToolTip = message
     End Sub

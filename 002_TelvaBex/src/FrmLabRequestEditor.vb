@@ -244,7 +244,7 @@ Partial Public Class FrmLabRequestEditor
         ' layout turns narrow below 1602 pixels and compact buttons are 77 wide.
         Dim factor = Math.Max(1.0, BtnRefresh.Height / 41.0)
         Dim narrow = ClientSize.Width < CInt(1060 * factor)
-        For Each command In New SimpleButton() {BtnFiles, BtnDeviceInbox, BtnRefresh}
+        For Each command As SimpleButton In New SimpleButton() {BtnFiles, BtnDeviceInbox, BtnRefresh}
             command.Text = If(narrow, "", command.AccessibleName)
             command.Width = CInt(If(narrow, 51, CInt(command.Tag)) * factor)
             command.ImageOptions.Location = If(narrow, ImageLocation.MiddleCenter, ImageLocation.MiddleRight)
