@@ -788,7 +788,7 @@ Public Class FrmLabManualSettings
         editor.Properties.PopupFormSize = New System.Drawing.Size(500, 360)
         editor.Properties.PopupView = view
         view.Columns.AddVisible(display, hint)
-        VelratoGridAlignment.CenterAllColumns(view)
+        SilaGridAlignment.CenterAllColumns(view)
         view.OptionsFind.AlwaysVisible = True
         view.OptionsFind.FindFilterColumns = fields
         view.OptionsView.ShowGroupPanel = False

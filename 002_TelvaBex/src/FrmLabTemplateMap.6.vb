@@ -18,6 +18,6 @@ Partial Class FrmLabTemplateMap
         ' therefore set the columns' left-to-right order.
         column.VisibleIndex = index
         column.Width = width
-        VelratoGridAlignment.CenterColumn(column)
+        SilaGridAlignment.CenterColumn(column)
     End Sub
 End Class

@@ -265,7 +265,7 @@ Partial Public Class FrmMarbleEditor
     Private Function IsRowComplete(ByVal operation As VelratoMarbleOperationDraft) As Boolean
         ' A row is complete when it has a service, plus edges if the service uses edges.
         Return operation.ServiceItemID > 0 AndAlso
-               (Not UsesEdges(operation) OrElse operation.Edges <> MarbleEdges.None)
+               (Not UsesEdges(operation) OrElse operation.Edges <> SilaMarbleEdges.None)
     End Function
 
     ''' <summary>

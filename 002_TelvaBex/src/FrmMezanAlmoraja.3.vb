@@ -131,7 +131,7 @@ Partial Class FrmMezanAlmoraja
         DesignerEditorAlignment(column.AppearanceHeader, 10.0F)
         ' The column is registered with the view before it is placed in the band.
         GridView1.Columns.Add(column)
-        VelratoGridAlignment.CenterColumn(column)
+        SilaGridAlignment.CenterColumn(column)
         band.Columns.Add(column)
         ' Band headers are centred only when a column is added through here, so a band filled any
         ' other way keeps its default alignment.
@@ -170,7 +170,7 @@ Partial Class FrmMezanAlmoraja
                 column.DisplayFormat.FormatString = "n3"
             End If
             view.Columns.Add(column)
-            VelratoGridAlignment.CenterColumn(column)
+            SilaGridAlignment.CenterColumn(column)
         Next
         Dim memoEdit As New DevExpress.XtraEditors.Repository.RepositoryItemMemoEdit With {
             .ReadOnly = True,

@@ -851,7 +851,7 @@ Partial Public Class FrmNursingStation
                 Tuple.Create("Status", "الحالة"), Tuple.Create("GivenBy", "بواسطة"),
                 Tuple.Create("GivenAt", "وقت التنفيذ"), Tuple.Create("Note", "ملاحظة / سبب")}
                 Dim columnData As DevExpress.XtraGrid.Columns.GridColumn = view.Columns.AddVisible(item.Item1, item.Item2)
-                VelratoGridAlignment.CenterColumn(columnData)
+                SilaGridAlignment.CenterColumn(columnData)
                 columnData.VisibleIndex = columnIndex
                 columnIndex += 1
             Next

@@ -109,7 +109,7 @@ Partial Class FrmPermissionBooks
         }
         assignedColumn.OptionsColumn.FixedWidth = True
         BooksView.Columns.Add(assignedColumn)
-        VelratoGridAlignment.CenterColumn(assignedColumn)
+        SilaGridAlignment.CenterColumn(assignedColumn)
         AddBookColumn("SheetName", "الدفتر", 1, width:=250)
         AddBookColumn("DocumentTypeName", "نوع المستند", 2, width:=140)
         AddBookColumn("BranchName", "الفرع", 3, width:=140)

@@ -120,7 +120,7 @@ Partial Public Class FrmPermissionBooks
         }
         column.OptionsColumn.AllowEdit = False
         BooksView.Columns.Add(column)
-        VelratoGridAlignment.CenterColumn(column)
+        SilaGridAlignment.CenterColumn(column)
     End Sub
 
     Private Shared Sub ConfigureCommand(button As SimpleButton, name As String, caption As String, hint As String, iconKey As String, resources As ComponentResourceManager)
