@@ -25,7 +25,7 @@ Partial Class FrmMarbleEditor
         Me.LineCountRepository = New DevExpress.XtraEditors.Repository.RepositoryItemTextEdit()
         Me.LineParcelRepository = New DevExpress.XtraEditors.Repository.RepositoryItemTextEdit()
         Me.GroupEdges = New DevExpress.XtraEditors.GroupControl()
-        Me.EdgeDrawing = New TelvaBex.SilaMarbleEdgeControl()
+        Me.EdgeDrawing = New TelvaBex.VelratoMarbleEdgeControl()
         Me.PanelPresets = New DevExpress.XtraEditors.PanelControl()
         Me.BtnLengthOne = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnLengthTwo = New DevExpress.XtraEditors.SimpleButton()
