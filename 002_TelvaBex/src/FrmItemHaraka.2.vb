@@ -28,22 +28,22 @@ Partial Public Class FrmItemHaraka
             _reportFooterPresenter = New VelratoInventoryReportFooterPresenter(GridView1, ReportStatisticsHost)
             _reportFooterPresenter.Attach(colDocumentDate)
             Dim ConnectionText As String = OBJ.SQLconn.ConnectionString
-            Dim CapturedNumbers = Global.PrivaFen.VelratoNumberFormat.Capture(ConnectionText)
+            Dim CapturedNumbers = Global.TelvaBex.VelratoNumberFormat.Capture(ConnectionText)
             ' Footer number formatting is switched on only when a format could be captured for
             ' this connection.
             _reportFooterPresenter.ConfigureCapturedNumbers(CapturedNumbers, Function() CapturedNumbers IsNot Nothing)
 
             ' The field names use ordinal keys, so they must match the grid field names exactly,
             ' including case.
-            _reportNumberGrid = Global.PrivaFen.VelratoNumberDisplayHooks.AttachGridCaptured(
+            _reportNumberGrid = Global.TelvaBex.VelratoNumberDisplayHooks.AttachGridCaptured(
                 Me,
                 GridView1,
                 ConnectionText,
                 Function() OBJ.SQLconn.ConnectionString,
-                New Dictionary(Of String, PrivaFen.VelratoNumberKind)(StringComparer.Ordinal) From {
-                    {"KmiaShra", PrivaFen.VelratoNumberKind.Quantity},
-                    {"KmiaPay", PrivaFen.VelratoNumberKind.Quantity},
-                    {"Melsavel", PrivaFen.VelratoNumberKind.Quantity}
+                New Dictionary(Of String, TelvaBex.VelratoNumberKind)(StringComparer.Ordinal) From {
+                    {"KmiaShra", TelvaBex.VelratoNumberKind.Quantity},
+                    {"KmiaPay", TelvaBex.VelratoNumberKind.Quantity},
+                    {"Melsavel", TelvaBex.VelratoNumberKind.Quantity}
                 },
                 CapturedNumbers,
                 Nothing,
@@ -269,9 +269,9 @@ Partial Public Class FrmItemHaraka
 
         _itemFilterController = New SilaItemFilterDimensionFilterController(ReportItemGroup, ReportItemClassification, OBJ.SQLconn.ConnectionString, True)
         _itemFilterController.Refresh()
-        Global.PrivaFen.VelratoDimensionUi.ApplyProjectLayoutFilter(ProjectID, ProjectName, ReportLayoutProjectName)
-        Global.PrivaFen.VelratoDimensionUi.ApplyBranchLayoutFilter(BranchID, BranchName, ReportLayoutBranchName)
-        Global.PrivaFen.VelratoReportDimensions.ApplyCostCenterLayoutFilter(TreeCostID, TreeCostName, ReportLayoutTreeCostName)
+        Global.TelvaBex.SilaDimensionUi.ApplyProjectLayoutFilter(ProjectID, ProjectName, ReportLayoutProjectName)
+        Global.TelvaBex.SilaDimensionUi.ApplyBranchLayoutFilter(BranchID, BranchName, ReportLayoutBranchName)
+        Global.TelvaBex.SilaReportDimensions.ApplyCostCenterLayoutFilter(TreeCostID, TreeCostName, ReportLayoutTreeCostName)
         ' This must run after StoreName.Enabled is set above, because BtnNew_Click keeps the
         ' current store only when the store editor is locked.
         BtnNew_Click(Nothing, Nothing)
@@ -314,7 +314,7 @@ Partial Public Class FrmItemHaraka
         _selectedItemCategoryID = Nothing
         If _itemFilterController IsNot Nothing Then _itemFilterController.Clear()
         OBJ.ClearControls(Me, "CLEAR")
-        Global.PrivaFen.VelratoDimensionUi.ResetReportBranch(BranchID, BranchName)
+        Global.TelvaBex.SilaDimensionUi.ResetReportBranch(BranchID, BranchName)
 
         If StoreEnabled = False Then : StoreID.Text = CurrentStoreID : StoreName.Text = CurrentStoreName : End If
         If Not IsNothing(UserDr) Then
@@ -325,7 +325,7 @@ Partial Public Class FrmItemHaraka
 
         'سماح او منع تعديل مركز التكلفة
         If FormAccess("مراكز التكلفة", False) = False OrElse (Not IsNothing(UserDr) AndAlso UserDr("ChangeTreeCost") = 0) Then : TreeCostName.Enabled = False : Else : TreeCostName.Enabled = True : End If
-        PrivaFen.VelratoReportDimensions.ResetCostCenterFilter(TreeCostID, TreeCostName)
+        TelvaBex.SilaReportDimensions.ResetCostCenterFilter(TreeCostID, TreeCostName)
 
         GridControl1.DataSource = Nothing
         ' The range defaults to the fiscal year start through today.
@@ -365,7 +365,7 @@ Partial Public Class FrmItemHaraka
         Dim Link As New PrintableComponentLink(PrintingSystem)
         PrintingSystem.Links.Add(Link)
         Link.Component = GridControl1
-        Global.PrivaFen.VelratoGridPrint.PrepareRightToLeft(Link)
+        Global.TelvaBex.SilaGridPrint.PrepareRightToLeft(Link)
         ColumnPlan().PreparePrint(Link)
         Link.RightToLeftLayout = True
         VelratoReportFrame.Apply(Link, BuildPrintFrame(company))
