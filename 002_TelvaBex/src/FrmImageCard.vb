@@ -28,7 +28,7 @@ Public Class FrmImageCard
             ERR = OBJ.AddNewRowByTableName("TblFingerPrint", Me)
             ' The soft delete above has already run when this fails.
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmImageCard.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmImageCard.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
                 Exit Sub
             End If
             XtraMessageBox.Show("تـم إدخـال بـصـمـة الإصـبـع بـنـجـاح", "الحـفـظ", MessageBoxButtons.OK, MessageBoxIcon.Information)

@@ -57,7 +57,7 @@ Public Class FrmInfo
                     _infoLoadFailed = False
                 End With
             Catch ex As Exception
-                Call FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmInfo.Frm_Info_Load", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+                Call FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmInfo.Frm_Info_Load", Me, ex.Message, MessageBoxIcon.Exclamation, "")
             End Try
         End Using
 
@@ -79,13 +79,13 @@ Public Class FrmInfo
         Catch ex As Exception
             ' The outcome of an exception is unknown, so it is not reported as a failure.
             SaveStatus.ReportSaveUnknown(saveToken)
-            Call FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر تأكيد الحفظ. أعد قراءة البيانات قبل المحاولة.", ex, "FrmInfo.btn_save_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            Call FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر تأكيد الحفظ. أعد قراءة البيانات قبل المحاولة.", ex, "FrmInfo.btn_save_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
             Exit Sub
         End Try
 
         If ERR.Trim <> "" Then
             SaveStatus.ReportSaveUnknown(saveToken)
-            Call FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmInfo.btn_save_Click", Me, MessageBoxIcon.Exclamation)
+            Call FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmInfo.btn_save_Click", Me, MessageBoxIcon.Exclamation)
         Else
             _infoHasRow = True
             SaveStatus.ReportSaved(saveToken, "تم حفظ بيانات الشركة")
@@ -121,7 +121,7 @@ Public Class FrmInfo
             ' Clears the name even if it was loaded earlier, so a name without a copied file is
             ' not saved.
             ImagePath.Text = ""
-            Call FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmInfo.BtnSelectImage_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            Call FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmInfo.BtnSelectImage_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 End Class

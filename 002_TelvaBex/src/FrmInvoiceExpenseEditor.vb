@@ -53,7 +53,7 @@ Public Class FrmInvoiceExpenseEditor
                                           _entry.CommitLines()
                                           Me.DialogResult = DialogResult.OK
                                       Catch ex As Exception
-                                          Call FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmInvoiceExpenseEditor.New", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+                                          Call FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmInvoiceExpenseEditor.New", Me, ex.Message, MessageBoxIcon.Exclamation, "")
                                       End Try
                                   End Sub
 

@@ -77,7 +77,7 @@ Partial Public Class FrmItem
                         If OBJ.ToDec(BarcodeID.Text, Nothing) <> 0 Then
                             ERR = OBJ.UpdateRowByTableName("TblBarcode", "BarcodeID", BarcodeID.Text, Me, False, False, Nothing)
                             If ERR <> "" Then
-                                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & vbNewLine & ERR.Trim, "FrmItem.BtnSaveBarcode_Click", Me, MessageBoxIcon.Error) : Exit Sub
+                                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & vbNewLine & ERR.Trim, "FrmItem.BtnSaveBarcode_Click", Me, MessageBoxIcon.Error) : Exit Sub
                             End If
                         End If
                         Dim strSave As String = "تعديل الباركود: [ " & ItemBarcode.Text & " ]  في الصنف: [ " & OBJ.ToDec(ItemID.Text, Nothing) & " - " & ItemName.Text.Trim & " ]  إلى " & ItemBarcode.Text.Trim & Cysarex & "  عند الساعة: " & Now & " "
@@ -88,7 +88,7 @@ Partial Public Class FrmItem
                 ' This is reached only when the trimmed barcode exists on no item.
                 ERR = OBJ.AddNewRowByTableName("TblBarcode", Me, False, Nothing)
                 If ERR <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbNewLine & ERR.Trim, "FrmItem.BtnSaveBarcode_Click", Me, MessageBoxIcon.Error) : Exit Sub
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbNewLine & ERR.Trim, "FrmItem.BtnSaveBarcode_Click", Me, MessageBoxIcon.Error) : Exit Sub
                 End If
                 ' The item's default barcode is reset to a barcode of this item with no pack
                 ' value. If there is none, the subquery yields NULL. TOP(1) has no ORDER BY, so
@@ -124,7 +124,7 @@ Partial Public Class FrmItem
         If XtraMessageBox.Show("هـل تريد تأكيد حذف الـبيانات ؟", "رسـالة", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.No Then Exit Sub
         ERR = OBJ.DeleteRowByTableName("TblBarcode", "BarcodeID", OBJ.ToDec(BarcodeID.Text, Nothing), Me, False)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حذف السجل" & vbNewLine & ERR.Trim, "FrmItem.BtnDeleteBarcode_Click", Me, MessageBoxIcon.Error) : Exit Sub
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حذف السجل" & vbNewLine & ERR.Trim, "FrmItem.BtnDeleteBarcode_Click", Me, MessageBoxIcon.Error) : Exit Sub
         End If
         ' The deleted barcode may have been the default, so the default is recomputed the same way
         ' as after an insert.

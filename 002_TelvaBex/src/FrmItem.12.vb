@@ -152,7 +152,7 @@ Partial Public Class FrmItem
                 Me.ItemCodeSeriesID.Text = SilaItemSavePreparationService.ResolveDefaultSeriesID(Me.ItemMasterConnectionString).ToString
                 RefreshCurrentItemMasterNames()
             Catch ex As Exception
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر استعادة سلسلة الأرقام الافتراضية.", ex, "FrmItem.ItemCodeSeriesName_KeyDown", Me, "تعذر استعادة سلسلة الأرقام الافتراضية: " & ex.Message, MessageBoxIcon.Error, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر استعادة سلسلة الأرقام الافتراضية.", ex, "FrmItem.ItemCodeSeriesName_KeyDown", Me, "تعذر استعادة سلسلة الأرقام الافتراضية: " & ex.Message, MessageBoxIcon.Error, "")
             End Try
             e.Handled = True
         End If
@@ -224,7 +224,7 @@ Partial Public Class FrmItem
             RunItemRefreshWithoutWaiting(FillGrid(""))
             RunItemRefreshWithoutWaiting(FillStore(""))
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر تحديث تعريفات شاشة الصنف.", ex, "FrmItem.UcItemMasterManagement1_MastersChanged", Me, "تعذر تحديث تعريفات شاشة الصنف: " & ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر تحديث تعريفات شاشة الصنف.", ex, "FrmItem.UcItemMasterManagement1_MastersChanged", Me, "تعذر تحديث تعريفات شاشة الصنف: " & ex.Message, MessageBoxIcon.Error, "")
         End Try
     End Sub
 
@@ -234,7 +234,7 @@ Partial Public Class FrmItem
         Try
             ApplyMasterSavedNavigation(e)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تم حفظ التعريف، لكن تعذر اختياره تلقائياً.", ex, "FrmItem.UcItemMasterManagement1_MasterSaved", Me, "تم حفظ التعريف، لكن تعذر اختياره تلقائياً: " & ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تم حفظ التعريف، لكن تعذر اختياره تلقائياً.", ex, "FrmItem.UcItemMasterManagement1_MasterSaved", Me, "تم حفظ التعريف، لكن تعذر اختياره تلقائياً: " & ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
 
         ' Kept apart from the navigation block so the lists still refresh when selecting the saved
@@ -247,7 +247,7 @@ Partial Public Class FrmItem
                 RunItemRefreshWithoutWaiting(FillStore(""))
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تم حفظ التعريف، لكن تعذر تحديث قوائم شاشة الصنف.", ex, "FrmItem.UcItemMasterManagement1_MasterSaved", Me, "تم حفظ التعريف، لكن تعذر تحديث قوائم شاشة الصنف: " & ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تم حفظ التعريف، لكن تعذر تحديث قوائم شاشة الصنف.", ex, "FrmItem.UcItemMasterManagement1_MasterSaved", Me, "تم حفظ التعريف، لكن تعذر تحديث قوائم شاشة الصنف: " & ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 

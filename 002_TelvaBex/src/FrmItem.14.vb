@@ -56,7 +56,7 @@ Partial Public Class FrmItem
             ' value.
             ERR = OBJ.SqlCommand("UPDATE TblProgSetting SET SarSarf=" & CurentSar & "", False)
             If ERR.Trim <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure(
+                FrmVelratoErrorDetails.ShowOpaqueFailure(
                     "تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
                     "خطأ في حفظ سعـر صـرف بيـع الأصناف" & vbCrLf & ERR.Trim,
                     "FrmItem.BtnNisbaCalc_Click", Me, System.Windows.Forms.MessageBoxIcon.Error)
@@ -192,7 +192,7 @@ Partial Public Class FrmItem
             Dim Process As New Process()
             Process.Start(PicItemFolder, "")
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.BtnOpenItemFolder_Click", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.BtnOpenItemFolder_Click", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 
@@ -228,7 +228,7 @@ Partial Public Class FrmItem
                 SetUserHistory(0, 0, "إضافة صورة صنف", "إضافة صورة للصنف [ " & OBJ.ToDec(ItemID.Text) & " - " & ItemName.Text.Trim & " ]  عند الساعة: " & Now & " ")
                 XtraMessageBox.Show("تم حفظ الصورة للصنف [ " & OBJ.ToDec(ItemID.Text) & " - " & ItemName.Text.Trim & " ] بنجاح ", "الـحـفـظ", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Catch ex As Exception
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.BtnSaveImage_Click", Me, ex.Message, MessageBoxIcon.Warning, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.BtnSaveImage_Click", Me, ex.Message, MessageBoxIcon.Warning, "")
             End Try
         End If
     End Sub
@@ -249,7 +249,7 @@ Partial Public Class FrmItem
             If MsgResult = Windows.Forms.DialogResult.No Then Exit Sub
             ERR = OBJ.SqlCommand("UPDATE TblItem SET ItemImage=NULL WHERE ItemID=" & OBJ.ToDec(ItemID.Text), False)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure(
+                FrmVelratoErrorDetails.ShowOpaqueFailure(
                     "تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR,
                     "FrmItem.BtnDeleteImage_Click", Me, System.Windows.Forms.MessageBoxIcon.Warning)
             Else
@@ -260,7 +260,7 @@ Partial Public Class FrmItem
             End If
             SetUserHistory(0, 0, "حذف صورة صنف", "حذف صورة الصنف [ " & OBJ.ToDec(ItemID.Text) & " - " & ItemName.Text.Trim & " ]  عند الساعة: " & Now & " ")
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.BtnDeleteImage_Click", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.BtnDeleteImage_Click", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 
@@ -300,7 +300,7 @@ Partial Public Class FrmItem
             FrmMakhzonHaraka.MinimizeBox = False
             FrmMakhzonHaraka.ShowDialog()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.BarMakhzonHaraka_ItemClick", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.BarMakhzonHaraka_ItemClick", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 
@@ -321,7 +321,7 @@ Partial Public Class FrmItem
             FrmItemHaraka.MinimizeBox = False
             FrmItemHaraka.ShowDialog()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.BarItemHaraka_ItemClick", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.BarItemHaraka_ItemClick", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 
@@ -354,7 +354,7 @@ Partial Public Class FrmItem
             ' quantities. The refresh is not awaited.
             RunItemRefreshWithoutWaiting(FillStore(""))
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.BarItemJard_ItemClick", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.BarItemJard_ItemClick", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 #End Region

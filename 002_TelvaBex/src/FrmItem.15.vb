@@ -186,7 +186,7 @@ Partial Public Class FrmItem
                         ' non-Latin names intact. The statement has no WHERE, so every row of
                         ' TblProgSetting gets the path.
                         ERR = OBJ.SqlCommand("UPDATE TblProgSetting SET CompanyMessage=N'" & FileNameTarget.Replace("'", "''") & "'", False)
-                        If ERR.Trim <> "" Then FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmItem.BtnCompanyMessage_MouseDown", Me, MessageBoxIcon.Exclamation)
+                        If ERR.Trim <> "" Then FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmItem.BtnCompanyMessage_MouseDown", Me, MessageBoxIcon.Exclamation)
                     End If
                 Else
                     Dim P As New Process
@@ -203,13 +203,13 @@ Partial Public Class FrmItem
                     My.Computer.FileSystem.CopyFile(fd.FileName, FileNameTarget, True)
                     CompanyMessage.Text = FileNameTarget
                     ERR = OBJ.SqlCommand("UPDATE TblProgSetting SET CompanyMessage=N'" & FileNameTarget.Replace("'", "''") & "'", False)
-                    If ERR.Trim <> "" Then FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmItem.BtnCompanyMessage_MouseDown", Me, MessageBoxIcon.Exclamation)
+                    If ERR.Trim <> "" Then FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmItem.BtnCompanyMessage_MouseDown", Me, MessageBoxIcon.Exclamation)
                 End If
             End If
         Catch ex As Exception
             ' On any failure the label is cleared, so it never shows a path that was not stored.
             CompanyMessage.Text = ""
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.BtnCompanyMessage_MouseDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.BtnCompanyMessage_MouseDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 
@@ -242,7 +242,7 @@ Partial Public Class FrmItem
                 Dim fr = New FrmItemHaraka() With {.SelectedItemID = ItemID, .SelectedItemName = ItemName, .SelectedSerialNumber = SerialNo, .MinimizeBox = False}
                 fr.ShowDialog()
             Catch ex As Exception
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.GridView6_DoubleClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.GridView6_DoubleClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
             End Try
         End If
     End Sub
@@ -317,7 +317,7 @@ Partial Public Class FrmItem
                 SetUserHistory(0, 0, "طباعة الرقم التسلسلي", Note)
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.GridView6_RowCellClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.GridView6_RowCellClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 End Class

@@ -67,7 +67,7 @@ Partial Public Class FrmItem
         ' Errors from every statement are joined into ERR. Statements that already succeeded are
         ' not undone here.
         If ERR.Trim <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في تحديث أسـعـار بيع الأصناف" & vbCrLf & ERR.Trim, "FrmItem.BtnSetItemSar_Click", Me, MessageBoxIcon.Error)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في تحديث أسـعـار بيع الأصناف" & vbCrLf & ERR.Trim, "FrmItem.BtnSetItemSar_Click", Me, MessageBoxIcon.Error)
         Else
             XtraMessageBox.Show("تم تحديث أسـعـار بيع الأصناف بنجاح ", "التحديث", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Dim HIStr As String = "تحديث أسـعـار بيع الأصناف" & " " & "أسعار بيع الأصناف بنسبة" & " [ " & nsba & " " & "% " & " و " & nsba1 & " " & "% ]  في [ " & "بطاقة الصنف" & " ]  عند الساعة: " & Now & " "

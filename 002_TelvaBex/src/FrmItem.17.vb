@@ -183,7 +183,7 @@ Partial Public Class FrmItem
                 SearchItem()
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.ItemName_KeyDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.ItemName_KeyDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
     Private Sub ChReportWithBigUnity_CheckedChanged(sender As Object, e As EventArgs) Handles ChSelectAllItem.CheckedChanged

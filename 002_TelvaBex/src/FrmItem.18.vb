@@ -131,7 +131,7 @@ Partial Public Class FrmItem
                 SilaInventoryAtomicOperations.SaveItemCommissions(Me.ItemMasterConnectionString, OBJ.ToDec(ItemID.Text, Nothing), tempTbl, Nothing)
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("لم يتم حفظ عمولات الصنف.", ex, "FrmItem.BtnSaveItemNisba_Click", Me, "لم يتم حفظ عمولات الصنف: " & ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("لم يتم حفظ عمولات الصنف.", ex, "FrmItem.BtnSaveItemNisba_Click", Me, "لم يتم حفظ عمولات الصنف: " & ex.Message, MessageBoxIcon.Error, "")
             Exit Sub
         End Try
 
@@ -262,7 +262,7 @@ Partial Public Class FrmItem
         Try
             rs = OBJ.GetDataTable(Aquery)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.BtnSearchItemGift_Click", Me, ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.BtnSearchItemGift_Click", Me, ex.Message, MessageBoxIcon.Error, "")
             Exit Sub
         End Try
 
@@ -321,7 +321,7 @@ Partial Public Class FrmItem
             SetUserHistory(0, 0, If(flage, "إضافة صنف الهدية", "تعديل صنف الهدية"), _
                            "الصنف: " & Me.ItemID.Text & "، سطر الهدية: " & newRowID & "، الهدية: " & Me.ItemNameGift.Text)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر حفظ الهدية.", ex, "FrmItem.BtnSaveGift_Click", Me, "تعذر حفظ الهدية: " & ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر حفظ الهدية.", ex, "FrmItem.BtnSaveGift_Click", Me, "تعذر حفظ الهدية: " & ex.Message, MessageBoxIcon.Error, "")
             Exit Sub
         End Try
 
@@ -338,7 +338,7 @@ Partial Public Class FrmItem
         Try
             SilaInventoryAtomicOperations.DeleteItemGift(Me.ItemMasterConnectionString, OBJ.ToDec(Me.ItemID.Text, Nothing), OBJ.ToDec(Me.IDNumberGift.Text, Nothing), Nothing)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر حذف الهدية.", ex, "FrmItem.BtnDeleteGift_Click", Me, "تعذر حذف الهدية: " & ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر حذف الهدية.", ex, "FrmItem.BtnDeleteGift_Click", Me, "تعذر حذف الهدية: " & ex.Message, MessageBoxIcon.Error, "")
             Exit Sub
         End Try
 
@@ -372,7 +372,7 @@ Partial Public Class FrmItem
                                       "FROM TblItemGift a WHERE IDNumber=" & Number
 
                 ERR = OBJ.GetDataRowByQuery(Query, XtraTabPageGift)
-                If ERR <> "" Then FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmItem.GridView7_DoubleClick", Me, MessageBoxIcon.Error)
+                If ERR <> "" Then FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmItem.GridView7_DoubleClick", Me, MessageBoxIcon.Error)
                 UnitName.Select()
             End If
         End If

@@ -102,7 +102,7 @@ Partial Public Class FrmItem
                 SplashScreenManager.CloseDefaultWaitForm()
             Catch closeEx As Exception
             End Try
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.RunItemCostRepairAsync", Nothing, ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.RunItemCostRepairAsync", Nothing, ex.Message, MessageBoxIcon.Error, "")
             Return False
         Finally
             _costRepairRunning = False
@@ -193,7 +193,7 @@ Partial Public Class FrmItem
         Catch ex As Exception
             ' Errors from superseded refreshes are dropped silently.
             If Not FrmItemMasterUiLogic.CanApplyItemGridRefresh(requestVersion, Volatile.Read(_itemGridRefreshVersion), IsDisposed, Disposing) Then Return
-            FrmSilaErrorDetails.ShowFailureWithSeverity("خطأ أثناء تحميل البيانات.", ex, "FrmItem.FillGrid", Me, "خطأ أثناء تحميل البيانات: " & ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("خطأ أثناء تحميل البيانات.", ex, "FrmItem.FillGrid", Me, "خطأ أثناء تحميل البيانات: " & ex.Message, MessageBoxIcon.Error, "")
         End Try
     End Function
 
@@ -217,7 +217,7 @@ Partial Public Class FrmItem
             UnitSar.Text = "0.000"
 
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("خطأ أثناء تحميل البيانات.", ex, "FrmItem.FillUnity", Me, "خطأ أثناء تحميل البيانات: " & ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("خطأ أثناء تحميل البيانات.", ex, "FrmItem.FillUnity", Me, "خطأ أثناء تحميل البيانات: " & ex.Message, MessageBoxIcon.Error, "")
         End Try
     End Function
 End Class

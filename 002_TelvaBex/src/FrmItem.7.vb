@@ -106,7 +106,7 @@ Partial Public Class FrmItem
                 End Select
             Catch ex As Exception
                 ' Any exception during validation aborts the save. Nothing has been written yet.
-                FrmSilaErrorDetails.ShowFailureWithSeverity(
+                FrmVelratoErrorDetails.ShowFailureWithSeverity(
                     "تعذر التحقق من تعريفات الصنف.",
                     ex,
                     "FrmItem.BtnSave_Click",

@@ -21,7 +21,7 @@ Partial Public Class FrmItem
                 ' Item, units and barcodes are removed in one call, all keyed by the same ItemID.
                 ERR = OBJ.DeleteRowMultiTable("TblItem", "TblUnity", "TblBarcode", "ItemID", "ItemID", "ItemID", OBJ.ToDec(ItemID.Text), OBJ.ToDec(ItemID.Text), OBJ.ToDec(ItemID.Text), Me)
                 If ERR <> "" Then
-                    Call FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حذف السجل" & vbCrLf & ERR.Trim, "FrmItem.BtnDelete_Click", Me, MessageBoxIcon.Error)
+                    Call FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حذف السجل" & vbCrLf & ERR.Trim, "FrmItem.BtnDelete_Click", Me, MessageBoxIcon.Error)
                 Else
                     ' Nisba rows are deleted only after the main delete succeeded. If this step
                     ' fails, the item is already gone, and neither the history entry nor the form
@@ -29,7 +29,7 @@ Partial Public Class FrmItem
                     EnsureItemNisbaSchema()
                     ERR = OBJ.SqlCommand("DELETE FROM TblItemNisba WHERE ItemID=" & OBJ.ToDec(ItemID.Text))
                     If ERR <> "" Then
-                        Call FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حذف نسبة الصنف" & vbCrLf & ERR.Trim, "FrmItem.BtnDelete_Click", Me, MessageBoxIcon.Error)
+                        Call FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حذف نسبة الصنف" & vbCrLf & ERR.Trim, "FrmItem.BtnDelete_Click", Me, MessageBoxIcon.Error)
                         Exit Sub
                     End If
                     ' The log is written before BtnNew_Click clears the form, because it reads the
@@ -113,7 +113,7 @@ Partial Public Class FrmItem
             Try
                 ApplyNewItemMasterDefaults()
             Catch ex As Exception
-                Call FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر تحميل تعريفات الصنف الافتراضية.", ex, "FrmItem.BtnNew_Click", Me,
+                Call FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر تحميل تعريفات الصنف الافتراضية.", ex, "FrmItem.BtnNew_Click", Me,
                     "تعذر تحميل تعريفات الصنف الافتراضية: " & ex.Message, MessageBoxIcon.Error)
             End Try
 
@@ -293,7 +293,7 @@ Partial Public Class FrmItem
 
                 ' A load error is shown, but the method continues with whatever was filled.
                 If ERR <> "" Then
-                    Call FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmItem.ItemID_KeyDown", Me, MessageBoxIcon.Error)
+                    Call FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmItem.ItemID_KeyDown", Me, MessageBoxIcon.Error)
                 End If
                 Try
                     RememberOriginalItemMasterSelection()
@@ -303,7 +303,7 @@ Partial Public Class FrmItem
                     ' selection matches the editors' final values.
                     RememberOriginalItemMasterSelection()
                 Catch ex As Exception
-                    Call FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر تحميل أسماء تعريفات الصنف.", ex, "FrmItem.ItemID_KeyDown", Me,
+                    Call FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر تحميل أسماء تعريفات الصنف.", ex, "FrmItem.ItemID_KeyDown", Me,
                         "تعذر تحميل أسماء تعريفات الصنف: " & ex.Message, MessageBoxIcon.Error)
                 End Try
                 UnitKmia.Text = "0.000"

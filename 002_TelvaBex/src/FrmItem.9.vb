@@ -233,7 +233,7 @@ Partial Public Class FrmItem
                 If e.Column.Name <> colItemSar.Name Then
                     ERR = OBJ.UpdateFieldRow("TblItem", "ItemID", OBJ.ToDec(GridView1.GetFocusedRowCellValue(colItemID), Nothing), New Dictionary(Of String, Object) From {{FieldName, NewValue}}, False)
                     If ERR <> "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmItem.GridView1_CellValueChanged", Me, MessageBoxIcon.Exclamation)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmItem.GridView1_CellValueChanged", Me, MessageBoxIcon.Exclamation)
                         Exit Sub
                     End If
                 Else
@@ -252,7 +252,7 @@ Partial Public Class FrmItem
                     ' below trims it before testing.
                     ERR &= vbCrLf & OBJ.SqlCommand(Sql1, False)
                     If ERR.Trim <> "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في تعديل أسـعـار الصـنـف" & vbCrLf & ERR.Trim, "FrmItem.GridView1_CellValueChanged", Me, MessageBoxIcon.Error)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في تعديل أسـعـار الصـنـف" & vbCrLf & ERR.Trim, "FrmItem.GridView1_CellValueChanged", Me, MessageBoxIcon.Error)
                     End If
 
                     '-------------------------------
@@ -285,7 +285,7 @@ Partial Public Class FrmItem
                                 Sql = "UPDATE TblUnity SET UnitSar=" & uSar & " WHERE ItemID=" & UID & " AND UnitID=" & UNID & ""
                                 ERR = OBJ.SqlCommand(Sql, False)
                                 If ERR.Trim <> "" Then
-                                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في تعديل أسـعـار وحدات الصـنـف" & vbCrLf & ERR.Trim, "FrmItem.GridView1_CellValueChanged", Me, MessageBoxIcon.Error)
+                                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في تعديل أسـعـار وحدات الصـنـف" & vbCrLf & ERR.Trim, "FrmItem.GridView1_CellValueChanged", Me, MessageBoxIcon.Error)
                                 End If
                             Next
                             ' The loop also rounds the default unit, so this sets it back to the
@@ -293,7 +293,7 @@ Partial Public Class FrmItem
                             Sql = "UPDATE TblUnity SET UnitSar=" & CurSar & " WHERE ItemID=" & ItID & " AND UnitDefult=1"
                             ERR = OBJ.SqlCommand(Sql, False)
                             If ERR.Trim <> "" Then
-                                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في تعديل أسـعـار وحدات الصـنـف" & vbCrLf & ERR.Trim, "FrmItem.GridView1_CellValueChanged", Me, MessageBoxIcon.Error)
+                                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في تعديل أسـعـار وحدات الصـنـف" & vbCrLf & ERR.Trim, "FrmItem.GridView1_CellValueChanged", Me, MessageBoxIcon.Error)
                             End If
                         End If
 
@@ -317,7 +317,7 @@ Partial Public Class FrmItem
             SkipSearch = False
 
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.GridView1_KeyDown", Me,
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.GridView1_KeyDown", Me,
                                                         ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
@@ -391,7 +391,7 @@ Partial Public Class FrmItem
             UnitID.Text = "" : UnitName.Text = "" : UnitKmia.Text = "0.000" : UnitSar.Text = "0.000"
             ERR = OBJ.GetDataRowByQuery("SELECT * FROM TblUnity WHERE UnitID=" & UId, XtraTabPageUnity)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmItem.GridView2_DoubleClick", Me, MessageBoxIcon.Error)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmItem.GridView2_DoubleClick", Me, MessageBoxIcon.Error)
             End If
             UnitName.Select()
         End If
@@ -412,7 +412,7 @@ Partial Public Class FrmItem
         Dim Sql As String = "SELECT *, (SELECT UnitName FROM TblUnity WHERE UnitID=BarcodeUnitID) AS BarcodeUnitName FROM TblBarcode WHERE BarcodeID=" & SelectedBarcodeId.ToString(System.Globalization.CultureInfo.InvariantCulture) & " AND ItemID=" & CDec(OBJ.ToDec(ItemID.Text, Nothing)).ToString(System.Globalization.CultureInfo.InvariantCulture)
         ERR = OBJ.GetDataRowByQuery(Sql, GroupBarcode)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر قراءة بيانات الباركود. أعد تحميل الصنف ثم حاول مرة أخرى.", ERR, "FrmItem.LoadBarcodeEditor", Me, MessageBoxIcon.Error)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر قراءة بيانات الباركود. أعد تحميل الصنف ثم حاول مرة أخرى.", ERR, "FrmItem.LoadBarcodeEditor", Me, MessageBoxIcon.Error)
             Return False
         End If
         ' If the loaded BarcodeID does not match the chosen row, no barcode was loaded and False

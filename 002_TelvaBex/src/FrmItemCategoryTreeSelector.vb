@@ -250,7 +250,7 @@ Partial Public Class FrmItemCategoryTreeSelector
 
         Catch ex As Exception
 
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر حفظ الفئة الفرعية.",
                 ex,
                 "FrmItemCategoryTreeSelector.AddSubCategory",
@@ -297,7 +297,7 @@ Partial Public Class FrmItemCategoryTreeSelector
 
         Catch ex As Exception
 
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تم حفظ الفئة، لكن تعذر تحديث الشجرة.",
                 ex,
                 "FrmItemCategoryTreeSelector.AddSubCategory",

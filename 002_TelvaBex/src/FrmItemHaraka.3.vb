@@ -138,7 +138,7 @@ Partial Public Class FrmItemHaraka
         Catch ex As Exception
             ' A failed request that is already stale ends silently, with no message.
             If Me.IsCurrentItemSelectionRequest(connectionString, revision) Then
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر اختيار الصنف.", ex, "FrmItemHaraka.ApplyReportItemSelection", Me, "تعذر اختيار الصنف." & vbCrLf & ex.Message, MessageBoxIcon.Error, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر اختيار الصنف.", ex, "FrmItemHaraka.ApplyReportItemSelection", Me, "تعذر اختيار الصنف." & vbCrLf & ex.Message, MessageBoxIcon.Error, "")
             End If
 
             Return False
@@ -316,7 +316,7 @@ Partial Public Class FrmItemHaraka
                 OpenedFORM.Show(Me)
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemHaraka.GridView1_DoubleClick", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemHaraka.GridView1_DoubleClick", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 

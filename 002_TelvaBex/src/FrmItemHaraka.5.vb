@@ -203,7 +203,7 @@ Partial Public Class FrmItemHaraka
                 XtraMessageBox.Show(Me, "حركات هذا الصنف كثيرة جدًا فلم تكمل القراءة. حدّد «من تاريخ/إلى تاريخ» أقصر ثم أعد البحث.",
                                     "تنبيــه", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Else
-                FrmSilaErrorDetails.ShowFailureWithSeverity("خطـأ في جلب حـركـة الصنــف.", ex, NameOf(FrmItemHaraka) & "." & NameOf(BtnSearch_Click), Me, "خطـأ في جلب حـركـة الصنــف" & vbCrLf & ex.Message, MessageBoxIcon.Hand, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("خطـأ في جلب حـركـة الصنــف.", ex, NameOf(FrmItemHaraka) & "." & NameOf(BtnSearch_Click), Me, "خطـأ في جلب حـركـة الصنــف" & vbCrLf & ex.Message, MessageBoxIcon.Hand, "")
             End If
         End Try
         Finally

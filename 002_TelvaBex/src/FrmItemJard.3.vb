@@ -62,7 +62,7 @@ Partial Public Class FrmItemJard
                     QaidID.Text = OBJ.GetMaxID("TblQaidNo", "QaidID", "WHERE SaveUser=" & OBJ.ToDec(TelvaBexModule.User, Nothing))
                     'Check Add Record Success : 
                     If ERR <> "" OrElse OBJ.ToDec(QaidID.Text, Nothing) = 0 Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", $"لم يتم حفظ السجل{vbCrLf}{ERR.Trim}", "FrmItemJard.SaveTblQaid", Me, MessageBoxIcon.Hand)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", $"لم يتم حفظ السجل{vbCrLf}{ERR.Trim}", "FrmItemJard.SaveTblQaid", Me, MessageBoxIcon.Hand)
                         Exit Sub
                     End If
                     ' This links the count document to its entry. A later save then takes the
@@ -70,19 +70,19 @@ Partial Public Class FrmItemJard
                     ERR = OBJ.SqlCommand("UPDATE TblFatora SET QaidID=" & OBJ.ToDec(QaidID.Text, Nothing) & " WHERE FatoraID=" & OBJ.ToDec(FatoraID.Text, Nothing) & "  AND DocumentType=" & DocumentType_Sheet & "", False)
                     'Check Add Record Success : 
                     If ERR <> "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", $"لم يتم حفظ السجل{vbCrLf}{ERR.Trim}", "FrmItemJard.SaveTblQaid", Me, MessageBoxIcon.Hand)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", $"لم يتم حفظ السجل{vbCrLf}{ERR.Trim}", "FrmItemJard.SaveTblQaid", Me, MessageBoxIcon.Hand)
                         Exit Sub
                     End If
                 Else
                     ERR = OBJ.UpdateRowByQuery("SELECT * FROM TblQaidNo WHERE QaidID=" & OBJ.ToDec(QaidID.Text, Nothing), Me)
                     If ERR.Trim <> "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", $"لم يتم تعديل السجل{vbCrLf}{ERR.Trim}", "FrmItemJard.SaveTblQaid", Me, MessageBoxIcon.Hand)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", $"لم يتم تعديل السجل{vbCrLf}{ERR.Trim}", "FrmItemJard.SaveTblQaid", Me, MessageBoxIcon.Hand)
                     End If
                 End If
                 If OBJ.ToDec(ShiftID.Text, Nothing) <> 0 AndAlso OBJ.ToDec(QaidID.Text, Nothing) <> 0 Then
                     ERR = OBJ.SqlCommand("UPDATE TblQaidNo SET ShiftID=" & OBJ.ToDec(ShiftID.Text, Nothing) & " WHERE QaidID=" & OBJ.ToDec(QaidID.Text, Nothing), False)
                     If ERR.Trim <> "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", $"لم يتم حفظ رقم الوردية للقيد{vbCrLf}{ERR.Trim}", "FrmItemJard.SaveTblQaid", Me, MessageBoxIcon.Hand)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", $"لم يتم حفظ رقم الوردية للقيد{vbCrLf}{ERR.Trim}", "FrmItemJard.SaveTblQaid", Me, MessageBoxIcon.Hand)
                         Exit Sub
                     End If
                 End If
@@ -95,7 +95,7 @@ Partial Public Class FrmItemJard
                 ' duplicate pairs are not added.
                 ERR = OBJ.SqlCommand("DELETE FROM TblQaid WHERE QaidID=" & OBJ.ToDec(QaidID.Text, Nothing), False)
                 If ERR <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", $"لم يتم تعديل القيد بشكل صحيح{vbCrLf}{ERR.Trim}", "FrmItemJard.SaveTblQaid", Me, MessageBoxIcon.Hand)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", $"لم يتم تعديل القيد بشكل صحيح{vbCrLf}{ERR.Trim}", "FrmItemJard.SaveTblQaid", Me, MessageBoxIcon.Hand)
                     Exit Sub
                 Else
                     'Save TblQaid in First : 
@@ -129,7 +129,7 @@ Partial Public Class FrmItemJard
                                     }
                                 ERR = OBJ.AddFieldRow("TblQaid", QaidFields_Dr)
                                 If ERR <> "" Then
-                                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", $"لم يتم حفظ السجل{vbCrLf}{ERR.Trim}", "FrmItemJard.SaveTblQaid", Me, MessageBoxIcon.Hand)
+                                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", $"لم يتم حفظ السجل{vbCrLf}{ERR.Trim}", "FrmItemJard.SaveTblQaid", Me, MessageBoxIcon.Hand)
                                     Exit Sub
                                 End If
                                 ' إل 
@@ -154,7 +154,7 @@ Partial Public Class FrmItemJard
                                     }
                                 ERR = OBJ.AddFieldRow("TblQaid", QaidFields_Cr)
                                 If ERR <> "" Then
-                                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", $"لم يتم حفظ السجل{vbCrLf}{ERR.Trim}", "FrmItemJard.SaveTblQaid", Me, MessageBoxIcon.Hand)
+                                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", $"لم يتم حفظ السجل{vbCrLf}{ERR.Trim}", "FrmItemJard.SaveTblQaid", Me, MessageBoxIcon.Hand)
                                     Exit Sub
                                 End If
 
@@ -181,7 +181,7 @@ Partial Public Class FrmItemJard
                                     }
                                 ERR = OBJ.AddFieldRow("TblQaid", QaidFields_Dr)
                                 If ERR <> "" Then
-                                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", $"لم يتم حفظ السجل{vbCrLf}{ERR.Trim}", "FrmItemJard.SaveTblQaid", Me, MessageBoxIcon.Hand)
+                                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", $"لم يتم حفظ السجل{vbCrLf}{ERR.Trim}", "FrmItemJard.SaveTblQaid", Me, MessageBoxIcon.Hand)
                                     Exit Sub
                                 End If
 
@@ -205,7 +205,7 @@ Partial Public Class FrmItemJard
                                     }
                                 ERR = OBJ.AddFieldRow("TblQaid", QaidFields_Cr)
                                 If ERR <> "" Then
-                                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", $"لم يتم حفظ السجل{vbCrLf}{ERR.Trim}", "FrmItemJard.SaveTblQaid", Me, MessageBoxIcon.Hand)
+                                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", $"لم يتم حفظ السجل{vbCrLf}{ERR.Trim}", "FrmItemJard.SaveTblQaid", Me, MessageBoxIcon.Hand)
                                     Exit Sub
                                 End If
                             End If

@@ -88,7 +88,7 @@ SkipSlahiaDate:
         ' A failed statement does not stop the later ones. All error text is collected and shown
         ' once, after every statement has run.
         If ERR.Trim <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في تعديل رصـيد الأصنـاف" & ChrW(13) & ChrW(10) & ERR.Trim, "FrmItemJard.SetItemMelsavel", Me, MessageBoxIcon.Error)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في تعديل رصـيد الأصنـاف" & ChrW(13) & ChrW(10) & ERR.Trim, "FrmItemJard.SetItemMelsavel", Me, MessageBoxIcon.Error)
         End If
         ' Closing the wait form is likewise allowed to fail without raising.
         Try

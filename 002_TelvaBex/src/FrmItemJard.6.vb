@@ -115,7 +115,7 @@ Partial Public Class FrmItemJard
 
                 If ERR <> "" Then
                     ' On failure the form is reset so no partly loaded values are left on screen.
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmItemJard.ItemID_KeyDown", Me, MessageBoxIcon.Error)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmItemJard.ItemID_KeyDown", Me, MessageBoxIcon.Error)
                     BtnNew_Click(Nothing, Nothing)
                 Else
                     FillGrid(ItemIDTemp)

@@ -380,7 +380,7 @@ Partial Public Class FrmItemJard
                     Call BtnNew_Click(Nothing, Nothing)
 
                 Catch ex As Exception
-                    FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemJard.GridView1_DoubleClick", Me, ex.Message, System.Windows.Forms.MessageBoxIcon.[Error], "")
+                    FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemJard.GridView1_DoubleClick", Me, ex.Message, System.Windows.Forms.MessageBoxIcon.[Error], "")
                 End Try
 
             End If

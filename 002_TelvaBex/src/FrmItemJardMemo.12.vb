@@ -82,7 +82,7 @@ Partial Public Class FrmItemJardMemo
                 Txt_Barcode.Select()
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemJardMemo.NavigateSession", Me, ex.Message, MessageBoxIcon.Hand, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemJardMemo.NavigateSession", Me, ex.Message, MessageBoxIcon.Hand, "")
         End Try
     End Sub
 
@@ -123,7 +123,7 @@ Partial Public Class FrmItemJardMemo
             If draftSessionID <> 0 Then SetStatus("المسودة رقم " & draftSessionID.ToString(CultureInfo.CurrentCulture) & " محفوظة.")
             Txt_Barcode.Select()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemJardMemo.LblTitel_DoubleClick", Me, ex.Message, MessageBoxIcon.Hand, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemJardMemo.LblTitel_DoubleClick", Me, ex.Message, MessageBoxIcon.Hand, "")
         End Try
     End Sub
 
@@ -152,7 +152,7 @@ Partial Public Class FrmItemJardMemo
         Try
             Await TryOpenLatestDraftAsync()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemJardMemo.StoreName_ButtonClick", Me, ex.Message, MessageBoxIcon.Hand, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemJardMemo.StoreName_ButtonClick", Me, ex.Message, MessageBoxIcon.Hand, "")
         End Try
     End Sub
 

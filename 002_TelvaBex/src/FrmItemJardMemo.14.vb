@@ -142,7 +142,7 @@ Partial Public Class FrmItemJardMemo
             ' The busy state is cleared again because the failure may come from a step outside
             ' the inner Try blocks.
             SetBusy(False)
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemJardMemo.BtnApprove_Click", Me, ex.Message, MessageBoxIcon.Error)
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemJardMemo.BtnApprove_Click", Me, ex.Message, MessageBoxIcon.Error)
             Return False
         End Try
     End Function
@@ -174,7 +174,7 @@ Partial Public Class FrmItemJardMemo
             Await ReloadRowsAsync()
         Catch ex As Exception
             SetBusy(False)
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemJardMemo.BtnRefreshDiff_Click", Me, ex.Message, MessageBoxIcon.Error)
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemJardMemo.BtnRefreshDiff_Click", Me, ex.Message, MessageBoxIcon.Error)
         End Try
     End Sub
 

@@ -81,7 +81,7 @@ Partial Public Class FrmItemJardMemo
             End If
         Catch ex As Exception
             SetBusy(False, Nothing)
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                 ex,
                 "FrmItemJardMemo.RunAutoFill",
@@ -145,7 +145,7 @@ Partial Public Class FrmItemJardMemo
             Await ReloadRowsAsync()
         Catch ex As Exception
             SetBusy(False, Nothing)
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                 ex,
                 "FrmItemJardMemo.BtnCancelSession_Click",

@@ -330,7 +330,7 @@ Partial Public Class FrmItemJardMemo
                 If OBJ.ToDec(ItemID.Text, Nothing) <> 0 Then AfterItemResolved()
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemJardMemo.Txt_Barcode_KeyDown",
                 Me, ex.Message, MessageBoxIcon.Error, "")
         End Try

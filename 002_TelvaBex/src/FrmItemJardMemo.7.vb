@@ -87,7 +87,7 @@ Partial Public Class FrmItemJardMemo
             ClearItemFields()
             Txt_Barcode.Focus()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, NameOf(FrmItemJardMemo) & "." & NameOf(BtnSaveLine_Click), Me, ex.Message, MessageBoxIcon.Hand, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, NameOf(FrmItemJardMemo) & "." & NameOf(BtnSaveLine_Click), Me, ex.Message, MessageBoxIcon.Hand, "")
         End Try
     End Sub
 
@@ -177,7 +177,7 @@ Partial Public Class FrmItemJardMemo
                 If OBJ.ToDec(ItemID.Text) <> 0 Then AfterItemResolved()
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, NameOf(FrmItemJardMemo) & "." & NameOf(BtnSearchItem_Click), Me, ex.Message, MessageBoxIcon.Hand, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, NameOf(FrmItemJardMemo) & "." & NameOf(BtnSearchItem_Click), Me, ex.Message, MessageBoxIcon.Hand, "")
         End Try
     End Sub
 

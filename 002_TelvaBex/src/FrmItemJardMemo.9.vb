@@ -266,7 +266,7 @@ Partial Public Class FrmItemJardMemo
         Catch ex As Exception
             ' IsLoading is reset here as well, because an exception skips the normal reset.
             IsLoading = False
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemJardMemo.FrmItemJardMemo_Load", Me, ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemJardMemo.FrmItemJardMemo_Load", Me, ex.Message, MessageBoxIcon.Error, "")
         End Try
     End Sub
 
@@ -370,7 +370,7 @@ Partial Public Class FrmItemJardMemo
         Catch ex As Exception
             _busy = False
             IsLoading = False
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemJardMemo.BtnCreateBook_Click", Me, ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemJardMemo.BtnCreateBook_Click", Me, ex.Message, MessageBoxIcon.Error, "")
         End Try
     End Sub
 

@@ -18,7 +18,7 @@ Public Class FrmItemJardValueAudit
         Try
             GridControl1.DataSource = SilaItemJardValueCorrectionService.LoadAuditRows()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemJardValueAudit.LoadAudit", Me, ex.Message, MessageBoxIcon.Hand, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemJardValueAudit.LoadAudit", Me, ex.Message, MessageBoxIcon.Hand, "")
         End Try
     End Sub
 
@@ -60,7 +60,7 @@ Public Class FrmItemJardValueAudit
             ' submitted again from a stale grid.
             LoadAudit()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemJardValueAudit.BtnCorrect_Click", Me, ex.Message, MessageBoxIcon.Hand, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItemJardValueAudit.BtnCorrect_Click", Me, ex.Message, MessageBoxIcon.Hand, "")
         End Try
     End Sub
 

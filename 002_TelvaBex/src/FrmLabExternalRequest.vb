@@ -606,7 +606,7 @@ Private Sub SaveCase(ByVal followUp As AfterSave)
             "، وتعذرت الخطوة التالية. راجعها من «الحالات المسجلة» ولا تعِد تسجيلها.",
             "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
         SilaLabChrome.SetGuidance(StatusLabel, If(pendingSavedId > 0, message, ex.Message), LabGuidanceKind.Danger)
-        FrmSilaErrorDetails.ShowFailureWithSeverity(
+        FrmVelratoErrorDetails.ShowFailureWithSeverity(
             message, ex, "FrmLabExternalRequest.SaveClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
     Finally
         operation.Dispose()
@@ -881,7 +881,7 @@ Private Sub OpenResultsClicked(ByVal sender As Object, ByVal e As EventArgs) Han
         hasChanges = True
         LoadCases()
     Catch ex As Exception
-        FrmSilaErrorDetails.ShowFailureWithSeverity(
+        FrmVelratoErrorDetails.ShowFailureWithSeverity(
             "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.",
             ex, "FrmLabExternalRequest.OpenResultsClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
     End Try
@@ -919,7 +919,7 @@ Private Sub PrintResultClicked(ByVal sender As Object, ByVal e As EventArgs) Han
         End If
         LabResultPrinting.PreviewGrouped(ConnectionString, reportId, CurrentUser, Me)
     Catch ex As Exception
-        FrmSilaErrorDetails.ShowFailureWithSeverity(
+        FrmVelratoErrorDetails.ShowFailureWithSeverity(
             "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.",
             ex, "FrmLabExternalRequest.PrintResultClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
     End Try

@@ -24,7 +24,7 @@ Public Class FrmLabLabelSettings
             ReceptionEditor.Checked = LabLabelPrinting.LabelsAtReception()
             UpdateHint()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabLabelSettings.LoadSettings", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabLabelSettings.LoadSettings", Me, ex.Message, MessageBoxIcon.Exclamation, "")
             Me.Close()
         End Try
     End Sub
@@ -56,7 +56,7 @@ Public Class FrmLabLabelSettings
             Me.Close()
         Catch ex As Exception
             SilaLabChrome.SetGuidance(HintLabel, ex.Message, LabGuidanceKind.Danger)
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabLabelSettings.SaveSettings", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabLabelSettings.SaveSettings", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 End Class

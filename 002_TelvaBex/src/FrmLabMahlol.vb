@@ -19,7 +19,7 @@ Public Class FrmLabMahlol
         If OBJ.CheckRecordExsist("SELECT * FROM TblLabMahlol WHERE LabMahlolNo=" & OBJ.ToDec(lab_mahlol_no.Text) & " AND ISNULL(Del,0)<>1") = False Then
             ERR = OBJ.AddNewRowByTableName("TblLabMahlol", Me, False, Nothing)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmLabMahlol.BtnSave_Click", Me, MessageBoxIcon.Warning)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmLabMahlol.BtnSave_Click", Me, MessageBoxIcon.Warning)
             Else
                 ' Del is set to 0 explicitly after the insert; elsewhere rows with NULL Del are
                 ' also treated as live by ISNULL(Del,0)<>1.
@@ -32,7 +32,7 @@ Public Class FrmLabMahlol
             If XtraMessageBox.Show("هل تريد تأكـيـد التعديل ؟", "تأكيد التعديل", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2) = DialogResult.No Then Exit Sub
             ERR = OBJ.UpdateRowByTableName("TblLabMahlol", "LabMahlolNo", OBJ.ToDec(lab_mahlol_no.Text), Me, False, False, Nothing)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmLabMahlol.BtnSave_Click", Me, MessageBoxIcon.Warning)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmLabMahlol.BtnSave_Click", Me, MessageBoxIcon.Warning)
             Else
                 OBJ.SqlCommand("UPDATE TblLabMahlol SET EditUser=" & (User) & ", EditDate='" & Format(Now, "yyyy-MM-dd") & "', EditTime='" & Format(Now, "HH:mm:ss") & "' WHERE LabMahlolNo=" & OBJ.ToDec(lab_mahlol_no.Text))
                 Dim LogText As Object = "تعديل محلول معمل [ " & OBJ.ToDec(lab_mahlol_no.Text) & " - " & lab_mahlol_name.Text.Trim & " ]  عند الساعة: " & Now & " "
@@ -54,7 +54,7 @@ Public Class FrmLabMahlol
         ' hides it through the Del filter.
         ERR = OBJ.SqlCommand("UPDATE TblLabMahlol SET Del=1, DeleteUser=" & (User) & ", DeleteDate='" & Format(Now, "yyyy-MM-dd") & "', DeleteTime='" & Format(Now, "HH:mm:ss") & "' WHERE LabMahlolNo=" & OBJ.ToDec(lab_mahlol_no.Text))
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmLabMahlol.BtnDelete_Click", Me, MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmLabMahlol.BtnDelete_Click", Me, MessageBoxIcon.Warning)
         Else
             Dim LogText As Object = "حذف محلول معمل [ " & OBJ.ToDec(lab_mahlol_no.Text) & " - " & lab_mahlol_name.Text.Trim & " ]  عند الساعة: " & Now & " "
             SetUserHistory(0, OBJ.ToDec(lab_mahlol_no.Text), "حذف محلول معمل", LogText)
@@ -87,7 +87,7 @@ Public Class FrmLabMahlol
             If GridView1.GetFocusedRowCellValue(colLabMahlolNo) = Nothing Then Exit Sub
             OBJ.GetDataRowByQuery("SELECT * FROM TblLabMahlol WHERE LabMahlolNo=" & GridView1.GetFocusedRowCellValue(colLabMahlolNo) & " AND ISNULL(Del,0)<>1", Me)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabMahlol.GridView_DoubleClick", Me, ex.Message, MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabMahlol.GridView_DoubleClick", Me, ex.Message, MessageBoxIcon.Warning)
         End Try
     End Sub
     Private Sub FrmCompany_KeyDown(sender As Object, e As KeyEventArgs) Handles MyBase.KeyDown

@@ -15,7 +15,7 @@ Public Class FrmLabReportGroups
             If Not MedicalSpecialtySettingsService.CanConfigureLaboratory() Then Throw New UnauthorizedAccessException("لا توجد صلاحية إعداد المختبر.")
             ReloadGroups()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabReportGroups.LoadGroups", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabReportGroups.LoadGroups", Me, ex.Message, MessageBoxIcon.Exclamation, "")
             Me.Close()
         End Try
     End Sub
@@ -62,7 +62,7 @@ Public Class FrmLabReportGroups
             SilaLabChrome.SetGuidance(StatusLabel, "حُفظت المجموعة «" & savedName & "».", LabGuidanceKind.Success)
         Catch ex As Exception
             SilaLabChrome.SetGuidance(StatusLabel, ex.Message, LabGuidanceKind.Danger)
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabReportGroups.SaveGroup", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabReportGroups.SaveGroup", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 

@@ -51,7 +51,7 @@ Partial Public Class FrmLabResult
             Try
                 LoadServiceLab()
             Catch ex As Exception
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabResult.FrmLabResult_Load", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabResult.FrmLabResult_Load", Me, ex.Message, MessageBoxIcon.Exclamation, "")
                 Me.Close()
             End Try
             Exit Sub
@@ -118,7 +118,7 @@ Partial Public Class FrmLabResult
                 ' are written; if a later row update fails, the flag has already changed.
                 ERR = OBJ.SqlCommand("UPDATE TblKhedma SET VisitDon=" & visit_don.Text & " WHERE FatoraID=" & OBJ.ToDec(FatoraID.Text), False)
                 If ERR.Trim <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في حفظ نتيجة التحاليل " & vbCrLf & ERR, "FrmLabResult.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في حفظ نتيجة التحاليل " & vbCrLf & ERR, "FrmLabResult.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If
                 For i As Integer = 0 To GridView2.RowCount - 1
@@ -131,7 +131,7 @@ Partial Public Class FrmLabResult
                     ERR &= vbCrLf & OBJ.SqlCommand(sql, False)
                 Next
                 If ERR.Trim <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في حفظ نتيجة التحاليل " & vbCrLf & ERR, "FrmLabResult.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في حفظ نتيجة التحاليل " & vbCrLf & ERR, "FrmLabResult.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If
                 ' Reloads so the grid again shows the analysis names and normal ranges filled in
@@ -154,7 +154,7 @@ Partial Public Class FrmLabResult
                 End If
                 LoadServiceLab()
             Catch ex As Exception
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabResult.BtnNew_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabResult.BtnNew_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
             End Try
             Exit Sub
         End If
@@ -212,7 +212,7 @@ Partial Public Class FrmLabResult
                     End Using
                 End Using
             Catch ex As Exception
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabResult.BtnPrint_MouseDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabResult.BtnPrint_MouseDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
             End Try
             Exit Sub
         End If
@@ -282,7 +282,7 @@ Partial Public Class FrmLabResult
                 SetUserHistory(0, OBJ.ToDec(FatoraID.Text), "طباعة نتيجة معمل", "طباعة نتيجة معمل للفاتورة رقم [ " & OBJ.ToDec(FatoraID.Text) & " ]  عند الساعة: " & Now & " ")
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabResult.BtnPrint_MouseDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabResult.BtnPrint_MouseDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 

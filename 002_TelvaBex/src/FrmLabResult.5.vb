@@ -125,7 +125,7 @@ Partial Public Class FrmLabResult
                     LoadServiceLab()
                 End If
             Catch ex As Exception
-                FrmSilaErrorDetails.ShowFailureWithSeverity(
+                FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.",
                 ex,
                 "FrmLabResult.btn_scan_Click",

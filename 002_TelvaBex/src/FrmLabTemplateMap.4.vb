@@ -236,7 +236,7 @@ Partial Public Class FrmLabTemplateMap
                 "حُفظ القالب. اختر خدمة لربطه بها.")) & If(String.IsNullOrEmpty(mapNotice), "", " " & mapNotice)
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabTemplateMap.SaveClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabTemplateMap.SaveClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 

@@ -124,7 +124,7 @@ Partial Public Class FrmLabTemplateMap
             ' The status bar shows the short message, and the details dialog keeps the full
             ' exception.
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.",
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.",
                                            ex, "FrmLabTemplateMap.ApproveReferenceClicked", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub

@@ -23,7 +23,7 @@ Public Class FrmLabTubeTypes
             End If
             ReloadTypes()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabTubeTypes.LoadTypes", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabTubeTypes.LoadTypes", Me, ex.Message, MessageBoxIcon.Exclamation, "")
             Close()
         End Try
     End Sub
@@ -71,7 +71,7 @@ Public Class FrmLabTubeTypes
             SilaLabChrome.SetGuidance(StatusLabel, "حُفظ النوع «" & savedName & "». اختره لكل قالب من رأس شاشة القوالب.", LabGuidanceKind.Success)
         Catch ex As Exception
             SilaLabChrome.SetGuidance(StatusLabel, ex.Message, LabGuidanceKind.Danger)
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabTubeTypes.SaveType", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabTubeTypes.SaveType", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 

@@ -1164,7 +1164,7 @@ Partial Public Class FrmLabWorklist
             ' the specimens are already registered and collected.
             LabResultPrinting.PrintSpecimenLabels(ConnectionString, tubes.Select(Function(tube) tube.IDNumber).ToList(), CurrentUser, Me, False)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabWorklist.NewSpecimenClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabWorklist.NewSpecimenClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 
@@ -1172,7 +1172,7 @@ Partial Public Class FrmLabWorklist
         Try
             OpenTubes(FocusedContext(), Nothing, 0)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabWorklist.TubesClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabWorklist.TubesClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 
@@ -1252,7 +1252,7 @@ Partial Public Class FrmLabWorklist
             RestoreFocus(bill)
             If LeftCurrentFilter(bill) Then SetGuidance("رُفضت العينة وحُفظت الملاحظة؛ تجد الطلب في فلتر «عينة مرفوضة».", "sample")
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabWorklist.RejectClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabWorklist.RejectClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 
@@ -1265,7 +1265,7 @@ Partial Public Class FrmLabWorklist
             End Using
             LoadPage()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabWorklist.OpenResult", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabWorklist.OpenResult", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 
@@ -1283,7 +1283,7 @@ Partial Public Class FrmLabWorklist
             If report <= 0 Then Throw New InvalidOperationException("لا توجد نتيجة محفوظة لهذه الخدمة بعد.")
             LabResultPrinting.PreviewGrouped(ConnectionString, report, CurrentUser, Me)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabWorklist.PrintClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabWorklist.PrintClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 
@@ -1319,7 +1319,7 @@ Partial Public Class FrmLabWorklist
             If LeftCurrentFilter(bill) Then message &= " تجد الطلب في فلتر «مصادق»."
             SetGuidance(message & If(archiveMessage.Length > 0, " " & archiveMessage, ""), If(archiveFailed, "error", "published"))
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabWorklist.ApproveClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabWorklist.ApproveClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 
@@ -1345,7 +1345,7 @@ Partial Public Class FrmLabWorklist
             RestoreFocus(bill)
             SetGuidance("أُلغيت مصادقة " & revoked.ToString(Globalization.CultureInfo.CurrentCulture) & " تحليل؛ لن تُطبع حتى تُصادق من جديد.", "sample")
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabWorklist.RevokeRequestClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabWorklist.RevokeRequestClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 
@@ -1356,7 +1356,7 @@ Partial Public Class FrmLabWorklist
             If report <= 0 Then Throw New InvalidOperationException("لم تُتح نتيجة لهذه الخدمة بعد.")
             LabResultPrinting.PreviewGrouped(ConnectionString, report, CurrentUser, Me)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabWorklist.GroupedPrintClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabWorklist.GroupedPrintClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 
@@ -1369,7 +1369,7 @@ Partial Public Class FrmLabWorklist
             End If
             LabResultPrinting.PrintSpecimenLabels(ConnectionString, New List(Of Long) From {FocusedSpecimenId(context)}, CurrentUser, Me, False)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabWorklist.LabelClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabWorklist.LabelClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 

@@ -182,7 +182,7 @@ Partial Public Class FrmLogin
         Dim userMessage = TelvaBex.VelratoFailureDiagnostics.CustomerMessage(result?.UserMessage, "لم يكتمل تحديث قاعدة بيانات الشركة. الرجاء إكمال التحديث قبل تشغيل النظام.")
         ' Repeats the fallback in case CustomerMessage returns blank text.
         If String.IsNullOrWhiteSpace(userMessage) Then userMessage = "لم يكتمل تحديث قاعدة بيانات الشركة. الرجاء إكمال التحديث قبل تشغيل النظام."
-        TelvaBex.FrmSilaErrorDetails.ShowFailure(userMessage, result?.FailureException, "Startup.DatabaseUpdate", Me, diagnostic)
+        TelvaBex.FrmVelratoErrorDetails.ShowFailure(userMessage, result?.FailureException, "Startup.DatabaseUpdate", Me, diagnostic)
     End Sub
 
     Public Sub User_Setting()

@@ -47,7 +47,7 @@ Partial Public Class FrmLogin
         If OBJ.ToDec(User, Nothing) = 0 And ERR.Trim <> "" Then
             ' The collected text of every statement is passed along with the method name as the
             ' context.
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmLogin.DocumentType_Currency_Insert", Me, MessageBoxIcon.Exclamation)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmLogin.DocumentType_Currency_Insert", Me, MessageBoxIcon.Exclamation)
         End If
         ' ERR starts again here, so the next report holds only the document-number errors. A
         ' document number counts as missing when it is an empty string or NULL. It is then set to
@@ -66,7 +66,7 @@ Partial Public Class FrmLogin
         ' This reports the document-number pass separately. Its condition on ToDec(User, Nothing)
         ' differs from the one on the currency report above.
         If OBJ.ToDec(User, Nothing) And ERR.Trim <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmLogin.DocumentType_Currency_Insert", Me, MessageBoxIcon.Exclamation)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmLogin.DocumentType_Currency_Insert", Me, MessageBoxIcon.Exclamation)
         End If
 
         ' The move runs only if TblEsalQabd or TblEsalSarf holds at least one row. TblEsalTahweel
@@ -239,7 +239,7 @@ Partial Public Class FrmLogin
             ' This report has no check on User. Any error text from the move, the TblSheet updates
             ' or the drops is shown.
             If ERR.Trim <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmLogin.DocumentType_Currency_Insert", Me, MessageBoxIcon.Exclamation)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmLogin.DocumentType_Currency_Insert", Me, MessageBoxIcon.Exclamation)
             End If
 
 

@@ -90,7 +90,7 @@ Partial Public Class FrmMain
             SetUserHistory(0, 0, "تبديل الشركة", "خروج المستخدم من الشركة للانتقال إلى عميل أو شركة أخرى")
             Await VelratoStartupCoordinator.SwitchToCompanySelection(Me)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال الانتقال.", ex, "FrmMain.SwitchCloudCompany", Me,
                 "تعذر إكمال الانتقال. " & ex.Message, MessageBoxIcon.Asterisk, "")
         Finally

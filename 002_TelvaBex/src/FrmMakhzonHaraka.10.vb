@@ -57,7 +57,7 @@ Partial Public Class FrmMakhzonHaraka
             ' Logged only after the viewer closes; any earlier exception skips the log.
             SetUserHistory(0, 0, "عرض تقرير", "عرض [ " & Me.Text & " المجمعة ]   عند الساعة: " & Now & " ")
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("خطـأ في جلب حـركـة الصنــف.", ex, NameOf(FrmMakhzonHaraka) & "." & NameOf(BtnPrintGroupHaraka_Click), Me, "خطـأ في جلب حـركـة الصنــف" & vbNewLine & ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("خطـأ في جلب حـركـة الصنــف.", ex, NameOf(FrmMakhzonHaraka) & "." & NameOf(BtnPrintGroupHaraka_Click), Me, "خطـأ في جلب حـركـة الصنــف" & vbNewLine & ex.Message, MessageBoxIcon.Error, "")
         End Try
     End Sub
     Private Async Sub TxtItemBarcode_Click(sender As Object, e As EventArgs) Handles TxtItemBarcode.Click
@@ -99,7 +99,7 @@ Partial Public Class FrmMakhzonHaraka
         Catch ex As Exception
             ' Failures from stale lookups are dropped silently.
             If IsCurrentItemSelectionRequest(lookupConnection, lookupRevision) Then
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر البحث عن الباركود.", ex, NameOf(FrmMakhzonHaraka) & "." & NameOf(TxtItemBarcode_Click), Me, "تعذر البحث عن الباركود." & vbNewLine & ex.Message, MessageBoxIcon.Error, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر البحث عن الباركود.", ex, NameOf(FrmMakhzonHaraka) & "." & NameOf(TxtItemBarcode_Click), Me, "تعذر البحث عن الباركود." & vbNewLine & ex.Message, MessageBoxIcon.Error, "")
             End If
         Finally
             pendingReportScope?.Dispose()

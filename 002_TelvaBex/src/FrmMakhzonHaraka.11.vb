@@ -261,7 +261,7 @@ Partial Public Class FrmMakhzonHaraka
                 SetUserHistory(0, 0, "عرض تقرير", "عرض [ " & reportTitle & " ]   عند الساعة: " & Now() & " ")
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("خطـأ في جلب حـركـة الصنــف.", ex, "FrmMakhzonHaraka.BtnTopItemSale_Click", Me, "خطـأ في جلب حـركـة الصنــف" & vbCrLf & ex.Message, MessageBoxIcon.Error)
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("خطـأ في جلب حـركـة الصنــف.", ex, "FrmMakhzonHaraka.BtnTopItemSale_Click", Me, "خطـأ في جلب حـركـة الصنــف" & vbCrLf & ex.Message, MessageBoxIcon.Error)
         Finally
             If filterSuspension IsNot Nothing Then filterSuspension.Dispose()
             _reportQueryRunning = False

@@ -153,7 +153,7 @@ Partial Public Class FrmMakhzonHaraka
                 BtnSearch_Click(Nothing, Nothing)
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmMakhzonHaraka.CreateManufacturingDemand", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmMakhzonHaraka.CreateManufacturingDemand", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 

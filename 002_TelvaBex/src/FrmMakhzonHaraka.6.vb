@@ -108,7 +108,7 @@ Partial Public Class FrmMakhzonHaraka
             End If
         Catch ex As Exception
             ' This handler reports any failure in a dialog rather than letting it escape.
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmMakhzonHaraka.GridView1_DoubleClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmMakhzonHaraka.GridView1_DoubleClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
     Private Sub SlahiaDate_ButtonClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles SlahiaDate.ButtonClick

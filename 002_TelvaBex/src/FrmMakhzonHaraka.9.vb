@@ -540,7 +540,7 @@ Partial Public Class FrmMakhzonHaraka
 
 
         Catch Ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("خطـأ في جلب حـركـة الصنــف.", Ex, "FrmMakhzonHaraka.SearchReportAsync", Me, "خطـأ في جلب حـركـة الصنــف" & vbCrLf & Ex.Message, MessageBoxIcon.Hand, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("خطـأ في جلب حـركـة الصنــف.", Ex, "FrmMakhzonHaraka.SearchReportAsync", Me, "خطـأ في جلب حـركـة الصنــف" & vbCrLf & Ex.Message, MessageBoxIcon.Hand, "")
             Return False
         Finally
 

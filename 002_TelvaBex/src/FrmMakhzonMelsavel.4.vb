@@ -401,7 +401,7 @@ Partial Public Class FrmMakhzonMelsavel
             Frm_Haraka.Show(Me)
 
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                               ex, "FrmMakhzonMelsavel.GridView1_DoubleClick", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
 

@@ -102,7 +102,7 @@ Partial Public Class FrmMakhzonMelsavel
 
             Frm.ShowDialog(Me)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmMakhzonMelsavel.BarBarcodeCreator_ItemClick", Me, ex.Message, System.Windows.Forms.MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmMakhzonMelsavel.BarBarcodeCreator_ItemClick", Me, ex.Message, System.Windows.Forms.MessageBoxIcon.Exclamation, "")
         End Try
 
     End Sub

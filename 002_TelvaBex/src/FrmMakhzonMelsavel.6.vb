@@ -223,7 +223,7 @@ Partial Public Class FrmMakhzonMelsavel
             BtnPrint.Select()
             SetUserHistory(0, 0, "عرض تقرير", "عرض [ " & Me.Text & " ]  عند الساعة: " & Now & " ")
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("خطـأ في جلب البيانات.", ex, "FrmMakhzonMelsavel.BtnSearch_Click", Me, "خطـأ في جلب البيانات" & vbCrLf & ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("خطـأ في جلب البيانات.", ex, "FrmMakhzonMelsavel.BtnSearch_Click", Me, "خطـأ في جلب البيانات" & vbCrLf & ex.Message, MessageBoxIcon.Error, "")
         Finally
             If inputSuspension IsNot Nothing Then inputSuspension.Dispose()
             _reportQueryRunning = False

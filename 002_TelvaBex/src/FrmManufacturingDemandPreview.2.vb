@@ -311,7 +311,7 @@ Partial Public Class FrmManufacturingDemandPreview
             Close()
         Catch ex As Exception
             ' On failure the dialog stays open with its inputs kept.
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmManufacturingDemandPreview.CreateDraft", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmManufacturingDemandPreview.CreateDraft", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         Finally
             _busy = False
             UseWaitCursor = False

@@ -223,7 +223,7 @@ Partial Public Class FrmMarbleEditor
             Return True
         Catch ex As ArgumentException
             ' The message is shown only when showError is set. Silent callers just get False.
-            If showError Then FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmMarbleEditor.ReadDimensions", Me, ex.Message, MessageBoxIcon.Information, "")
+            If showError Then FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmMarbleEditor.ReadDimensions", Me, ex.Message, MessageBoxIcon.Information, "")
             Return False
         End Try
     End Function

@@ -383,7 +383,7 @@ Partial Public Class FrmMarbleEditor
         Try
             VelratoMarbleMath.ValidateGroupDimensions(draft)
         Catch ex As ArgumentException
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                                                        ex, "FrmMarbleEditor.ConfirmDraft", Me, ex.Message,
                                                        MessageBoxIcon.Information, "")
             Return False

@@ -241,7 +241,7 @@ WHERE a.Del <> 1
             SetUserHistory(0, 0, "عرض تقرير", "عرض [ " & Me.Text & " ]  عند الساعة: " & Now & " ")
 
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("خطـأ في جلب الحركـة.", ex, "FrmMojmalDakhl.BtnSearch_Click", Me,
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("خطـأ في جلب الحركـة.", ex, "FrmMojmalDakhl.BtnSearch_Click", Me,
                                                        "خطـأ في جلب الحركـة" & vbCrLf & ex.Message, MessageBoxIcon.Error, "")
         Finally
             If filterDisposable IsNot Nothing Then filterDisposable.Dispose()

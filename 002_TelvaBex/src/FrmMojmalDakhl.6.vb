@@ -47,7 +47,7 @@ Partial Public Class FrmMojmalDakhl
         Catch ex As Exception
             ' Failures from a stale request are dropped without a message.
             If IsCurrentItemSelectionRequest(barcodeLookupConnectionString, barcodeLookupSelection) Then
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر البحث عن الباركود.", ex, "FrmMojmalDakhl.TxtItemBarcode_Click",
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر البحث عن الباركود.", ex, "FrmMojmalDakhl.TxtItemBarcode_Click",
                                                             Me, "تعذر البحث عن الباركود." & vbNewLine & ex.Message, MessageBoxIcon.Hand, "")
             End If
         Finally

@@ -105,7 +105,7 @@ COLLATE Arabic_CI_AS;
             xcmd2.ExecuteNonQuery()
             conn_sqlserver_get2.Close()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmNewCompany.createconfig", Me, ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmNewCompany.createconfig", Me, ex.Message, MessageBoxIcon.Error, "")
         End Try
     End Sub
 
@@ -332,7 +332,7 @@ COLLATE Arabic_CI_AS;
                 SilaCompanyRegistryProvisioning.EnsureRegistry(BuildServerMasterConnectionString(), My.Settings.Company_db)
             Catch ex As Exception
                 Try : DevExpress.XtraSplashScreen.SplashScreenManager.CloseDefaultWaitForm() : Catch : End Try
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmNewCompany.wizardControl1_FinishClick", Me, ex.Message, MessageBoxIcon.Error, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmNewCompany.wizardControl1_FinishClick", Me, ex.Message, MessageBoxIcon.Error, "")
                 e.Cancel = True
                 Return
             End Try
@@ -456,7 +456,7 @@ COLLATE Arabic_CI_AS;
         ' Once the company is registered, a failure is shown as a warning and the form closes
         ' instead of offering a retry.
         If _companyRegistered Then
-            FrmSilaErrorDetails.ShowFailureWithSeverity("الشركة مسجلة ومتاحة، لكن لم يكتمل الإعداد الطبي. افتحها وأعد المحاولة من الإعدادات.",
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("الشركة مسجلة ومتاحة، لكن لم يكتمل الإعداد الطبي. افتحها وأعد المحاولة من الإعدادات.",
                                     failure, "FrmNewCompany.Finish", Me, "", MessageBoxIcon.Warning, "")
             Close()
             Return
@@ -469,7 +469,7 @@ COLLATE Arabic_CI_AS;
             message = SilaNewCompanyDatabaseCreation.BuildFailureMessage(SilaNewCompanyDatabaseCreation.CollectSqlNumbers(FindSqlException(failure)), Nothing, "تعذر إكمال إنشاء الشركة. تحقق من اتصال الخادم وصلاحيات الإنشاء وتحديث قاعدة البيانات قبل إعادة المحاولة.")
         End If
         StatusLabel.Text = message
-        FrmSilaErrorDetails.ShowFailure(message, failure, "FrmNewCompany.Finish", Me, "", "")
+        FrmVelratoErrorDetails.ShowFailure(message, failure, "FrmNewCompany.Finish", Me, "", "")
     End Sub
 
     ''' <summary>

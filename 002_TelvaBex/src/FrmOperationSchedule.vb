@@ -86,7 +86,7 @@ Partial Public Class FrmOperationSchedule
                 If ReminderTarget Is Nothing Then actingDocNo = ClinicalRecordRevisionService.ResolveDoctorNo(connectionString, userNo)
                 RefreshSchedule()
             Catch ex As Exception
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmOperationSchedule.ScheduleLoad", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmOperationSchedule.ScheduleLoad", Me, ex.Message, MessageBoxIcon.Exclamation, "")
                 ' Deferred so the form closes after the Load handler has returned, not from inside
                 ' it.
                 BeginInvoke(New Action(AddressOf Close))
@@ -217,7 +217,7 @@ Partial Public Class FrmOperationSchedule
                 SchedulerControl1.Visible = False : EmptyState.Visible = True : EditButton.Enabled = False
             End If
             Guidance.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmOperationSchedule.RefreshSchedule", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmOperationSchedule.RefreshSchedule", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 
@@ -502,7 +502,7 @@ Partial Public Class FrmOperationSchedule
                 NewBookingAt(interval.Interval.Start, If(mode = ModeDay, resourceId, 0), If(ByDoctorColumns, resourceId, selectedDoctorNo))
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmOperationSchedule.SchedulerDoubleClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmOperationSchedule.SchedulerDoubleClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 
@@ -569,7 +569,7 @@ Partial Public Class FrmOperationSchedule
                 ' failed save leaves the view as it was.
                 If FrmOperationBooking.SaveWithConfirmation(Me, connectionString, updated, userNo, actingDocNo) > 0 Then RefreshSchedule()
             Catch ex As Exception
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmOperationSchedule.MenuClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmOperationSchedule.MenuClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
             End Try
         End If
     End Sub

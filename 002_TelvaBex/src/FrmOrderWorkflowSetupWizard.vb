@@ -358,7 +358,7 @@ Partial Public Class FrmOrderWorkflowSetupWizard
             BtnExecute.Enabled = True
         Catch ex As Exception
             ' Any other failure goes to the error details dialog.
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذرت تهيئة دورة الأوامر ولم يُكتب شيء. تحقق من البيانات ثم أعد المحاولة.",
                 ex, "FrmOrderWorkflowSetupWizard.BtnExecute_Click", Me, ex.Message, MessageBoxIcon.Warning, "")
             BtnExecute.Enabled = True

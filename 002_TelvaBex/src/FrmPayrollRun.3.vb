@@ -197,7 +197,7 @@ Partial Public Class FrmPayrollRun
             End If
         End If
         If Not result.Success Then
-            FrmSilaErrorDetails.ShowResultFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", result.ErrorMessage, "FrmPayrollRun.BuildDraft", Me, MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowResultFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", result.ErrorMessage, "FrmPayrollRun.BuildDraft", Me, MessageBoxIcon.Warning)
             Return False
         End If
 
@@ -246,7 +246,7 @@ Partial Public Class FrmPayrollRun
         End If
         Dim result = SilaPayrollService.SaveDraft(_currentRunId, SelectedPeriodStart(), SelectedPeriodEnd(), savedSourceMode, RunNote.Text, _currentLines, componentsToSave, SelectedPayrollGroup(), classificationLevel)
         If Not result.Success Then
-            FrmSilaErrorDetails.ShowResultFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", result.ErrorMessage, "FrmPayrollRun.SaveCurrentDraft", Me, MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowResultFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", result.ErrorMessage, "FrmPayrollRun.SaveCurrentDraft", Me, MessageBoxIcon.Warning)
             Return False
         End If
 
@@ -281,7 +281,7 @@ Partial Public Class FrmPayrollRun
         ' Any non-blank text counts as failure. The dialog asks the user to reread the record
         ' because the outcome is not confirmed.
         If err.Trim <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", err, "FrmPayrollRun.BtnApprove_Click", Me, MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", err, "FrmPayrollRun.BtnApprove_Click", Me, MessageBoxIcon.Warning)
             Exit Sub
         End If
 
@@ -308,7 +308,7 @@ Partial Public Class FrmPayrollRun
         Dim status = SaveStatus.BeginOperation()
         Dim result = SilaPayrollService.PostRun(runId, selectedDocumentID)
         If Not result.Success Then
-            FrmSilaErrorDetails.ShowResultFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", result.ErrorMessage, "FrmPayrollRun.BtnPost_Click", Me, MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowResultFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", result.ErrorMessage, "FrmPayrollRun.BtnPost_Click", Me, MessageBoxIcon.Warning)
             Exit Sub
         End If
 

@@ -236,7 +236,7 @@ Public Class FrmPrescription
             GridView1.RefreshData()
             Return True
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("لم يتم حفظ الوصفة؛ بقيت البيانات السابقة والتعديلات المدخلة.", ex, "FrmPrescription.save_pres", Me, "لم يتم حفظ الوصفة؛ بقيت البيانات السابقة والتعديلات المدخلة. " & ex.Message, MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("لم يتم حفظ الوصفة؛ بقيت البيانات السابقة والتعديلات المدخلة.", ex, "FrmPrescription.save_pres", Me, "لم يتم حفظ الوصفة؛ بقيت البيانات السابقة والتعديلات المدخلة. " & ex.Message, MessageBoxIcon.Warning)
             Return False
         Finally
             savingPrescription = False
@@ -398,7 +398,7 @@ Public Class FrmPrescription
             ShowGuidance()
             StatusLabel.Text = "تُعرض الوصفة رقم " & chosenPrescriptionNo.ToString(Globalization.CultureInfo.InvariantCulture) & " من هذه المتابعة."
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر عرض الوصفة المطلوبة؛ لم تتغير البيانات المحفوظة.", ex, "FrmPrescription.ApplyChosenPrescription", Me, "تعذر عرض الوصفة المطلوبة. " & ex.Message, MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر عرض الوصفة المطلوبة؛ لم تتغير البيانات المحفوظة.", ex, "FrmPrescription.ApplyChosenPrescription", Me, "تعذر عرض الوصفة المطلوبة. " & ex.Message, MessageBoxIcon.Warning)
             RestoreListSelection()
         End Try
     End Sub
@@ -479,7 +479,7 @@ Public Class FrmPrescription
             QuickMedicinePanel.Enabled = False
             PrescriptionBar.Enabled = False
             StatusLabel.Text = "تعذر تحميل الوصفة؛ لم تتغير البيانات المحفوظة."
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر تحميل الوصفة. لم تتغير البيانات المحفوظة.", ex, "FrmPrescription.FrmPrescription_Load", Me, "تعذر تحميل الوصفة. لم تتغير البيانات المحفوظة. " & ex.Message, MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر تحميل الوصفة. لم تتغير البيانات المحفوظة.", ex, "FrmPrescription.FrmPrescription_Load", Me, "تعذر تحميل الوصفة. لم تتغير البيانات المحفوظة. " & ex.Message, MessageBoxIcon.Warning)
         End Try
     End Sub
 
@@ -708,7 +708,7 @@ Public Class FrmPrescription
                 End If
 
             Catch ex As Exception
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmPrescription.BtnPrint_MouseDown", Me, ex.Message, MessageBoxIcon.Warning)
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmPrescription.BtnPrint_MouseDown", Me, ex.Message, MessageBoxIcon.Warning)
             End Try
         End If
     End Sub

@@ -37,7 +37,7 @@ Public Class FrmPrice
             End If
             ERR = OBJ.AddNewRowByTableName("TblPrice", Me, False, Nothing)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmPrice.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmPrice.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
             Else
                 ' The save stamp is written in a second statement after the insert. It also forces
                 ' Del back to 0.
@@ -55,7 +55,7 @@ Public Class FrmPrice
             If DevExpress.XtraEditors.XtraMessageBox.Show("هل تريد تأكـيـد التعديل ؟", "تأكيد التعديل", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.No Then Exit Sub
             ERR = OBJ.UpdateRowByTableName("TblPrice", "PriceNo", OBJ.ToDec(PriceNo.Text, Nothing), Me, False, False, Nothing)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmPrice.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmPrice.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
             Else
                 Dim SqlStr As String = "UPDATE TblPrice SET " & _
                                         "EditUser=" & TelvaBexModule.User & ", " & _
@@ -94,7 +94,7 @@ Public Class FrmPrice
                                 "WHERE PriceNo=" & OBJ.ToDec(PriceNo.Text, Nothing)
         ERR = OBJ.SqlCommand(SqlStr, False)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmPrice.BtnDelete_Click", Me, MessageBoxIcon.Exclamation)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmPrice.BtnDelete_Click", Me, MessageBoxIcon.Exclamation)
         Else
             SetUserHistory(0, OBJ.ToDec(PriceNo.Text, Nothing), "حذف فئة سعرية", "حذف فئة سعرية [ " & OBJ.ToDec(PriceNo.Text, Nothing) & " - " & PriceName.Text.Trim() & " ]  عند الساعة: " & Now() & " ")
         End If
@@ -132,7 +132,7 @@ Public Class FrmPrice
             If GridView1.GetFocusedRowCellValue(G_price_no) = Nothing Then Exit Sub
             OBJ.GetDataRowByQuery("SELECT * FROM TblPrice WHERE PriceNo=" & GridView1.GetFocusedRowCellValue(G_price_no) & " AND ISNULL(Del,0)<>1", Me)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmPrice.GridView_DoubleClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmPrice.GridView_DoubleClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 

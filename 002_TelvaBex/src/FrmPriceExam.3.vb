@@ -33,7 +33,7 @@ Partial Public Class FrmPriceExam
         ' department.
         ERR = OBJ.AddNewRowByDelete("TblPriceExam", "PriceExamNo", OBJ.ToDec(PriceExamNo.Text), " AND EiadaNo=" & OBJ.ToDec(EiadaNo.Text) & "", Me, False, True, GridView1)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmPriceExam.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmPriceExam.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
         Else
             Dim MyString3 As String = "حفظ أسعار خدمات مستشفى لقائمة [ " & PriceExamName.Text.Trim & " ] والقسم [ " & EiadaName.Text.Trim & " ]  عند الساعة: " & Now & " "
             SetUserHistory(Nothing, OBJ.ToDec(PriceExamNo.Text), "حفظ أسعار خدمات مستشفى", MyString3)
@@ -59,7 +59,7 @@ Partial Public Class FrmPriceExam
         Dim StrTbl1 As String = "UPDATE TblPriceExam SET Del=1, DeleteUser=" & User & ", DeleteDate='" & Format(Now, "yyyy-MM-dd") & "', DeleteTime='" & Format(Now, "HH:mm:ss") & "' WHERE PriceExamNo=" & OBJ.ToDec(PriceExamNo.Text) & " AND EiadaNo=" & OBJ.ToDec(EiadaNo.Text)
         ERR = OBJ.SqlCommand(StrTbl1, False)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmPriceExam.BtnDelete_Click", Me, MessageBoxIcon.Exclamation)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmPriceExam.BtnDelete_Click", Me, MessageBoxIcon.Exclamation)
         Else
             Dim MyString3 As String = "حذف أسعار خدمات مستشفى لقائمة [ " & PriceExamName.Text.Trim & " ] والقسم [ " & EiadaName.Text.Trim & " ]  عند الساعة: " & Now & " "
             SetUserHistory(Nothing, OBJ.ToDec(PriceExamNo.Text), "حذف أسعار خدمات مستشفى", MyString3)
@@ -213,7 +213,7 @@ Partial Public Class FrmPriceExam
                     ERR = OBJ.UpdateRowByTableName("TblPriceExamNo", "PriceExamNo", OBJ.ToDec(PriceExamNo.Text), Me, False, False, Nothing) : Dim StrTbl2 As String = "UPDATE TblPriceExamNo SET EditUser=" & User & ", EditDate='" & Format(Now, "yyyy-MM-dd") & "', EditTime='" & Format(Now, "HH:mm:ss") & "' WHERE PriceExamNo=" & OBJ.ToDec(PriceExamNo.Text) : OBJ.SqlCommand(StrTbl2, False)
                 End If
                 If ERR <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmPriceExam.price_exam_name_KeyDown", Me, MessageBoxIcon.Exclamation)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmPriceExam.price_exam_name_KeyDown", Me, MessageBoxIcon.Exclamation)
                 End If
 
                 PriceExamName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
@@ -234,7 +234,7 @@ Partial Public Class FrmPriceExam
                 ERR = OBJ.SqlCommand(StrTbl4, False)
             End If
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmPriceExam.price_exam_name_KeyDown", Me, MessageBoxIcon.Exclamation)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmPriceExam.price_exam_name_KeyDown", Me, MessageBoxIcon.Exclamation)
             End If
 
             PriceExamName.Text = "" : PriceExamNo.Text = ""

@@ -167,7 +167,7 @@ Public Class FrmProject
                 NewProject()
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                 ex,
                 "FrmProject.ProjectFormShown",
@@ -355,7 +355,7 @@ Public Class FrmProject
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message,
                 "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                 ex,
                 "FrmProject.SaveProjectClick",
@@ -390,7 +390,7 @@ Public Class FrmProject
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message,
                 "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                 ex,
                 "FrmProject.DeleteProjectClick",
@@ -422,7 +422,7 @@ Public Class FrmProject
             Catch ex As Exception
                 StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message,
                     "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-                FrmSilaErrorDetails.ShowFailureWithSeverity(
+                FrmVelratoErrorDetails.ShowFailureWithSeverity(
                     "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                     ex,
                     "FrmProject.PrintProjectsClick",
@@ -456,7 +456,7 @@ Public Class FrmProject
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message,
                 "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                 ex,
                 "FrmProject.PrintProjectsClick",
@@ -886,7 +886,7 @@ Public Class FrmProject
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message,
                 "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                 ex,
                 "FrmProject.DeleteFocusedItem",
@@ -945,7 +945,7 @@ Public Class FrmProject
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message,
                 "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                 ex,
                 "FrmProject.ResetItemAlerts",

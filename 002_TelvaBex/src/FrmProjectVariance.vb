@@ -124,7 +124,7 @@ Partial Public Class FrmProjectVariance
                     End Sub))
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmProjectVariance.VarianceLoad", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmProjectVariance.VarianceLoad", Me, ex.Message, MessageBoxIcon.Exclamation, "")
             ' Posted rather than called directly so the Load handler finishes before the form
             ' closes.
             Me.BeginInvoke(New System.Windows.Forms.MethodInvoker(AddressOf Me.Close))
@@ -210,7 +210,7 @@ Partial Public Class FrmProjectVariance
             TelvaBexModule.SetUserHistory(0, 0, "عرض تقرير", "عرض [ " & Me.Text & " ] للمشروع [ " & ProjectName.Text.Trim() & " ] عند الساعة: " & Now & " ")
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmProjectVariance.SearchClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmProjectVariance.SearchClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         Finally
             Cursor = Cursors.Default
         End Try

@@ -289,7 +289,7 @@ Partial Public Class FrmPurchaseAnalysis
                 BtnSearch.PerformClick()
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر فتح «تحليل المشتريات».", ex,
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر فتح «تحليل المشتريات».", ex,
                 "FrmPurchaseAnalysis.AnalysisLoad", Me, ex.Message, MessageBoxIcon.Exclamation, "")
             ' Close is queued with BeginInvoke so that it runs only after the Load handler has
             ' returned, instead of closing the form while Load is still running.

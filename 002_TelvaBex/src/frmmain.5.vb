@@ -154,7 +154,7 @@ Partial Public Class FrmMain
             End Select
             If markAfterOpen AndAlso item.ReminderID > 0 Then SilaReminderService.MarkRead(ReminderConnectionString(), item)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmMain.ReminderOpenRequested", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmMain.ReminderOpenRequested", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 
