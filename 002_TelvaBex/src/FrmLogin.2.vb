@@ -45,7 +45,7 @@ Partial Public Class FrmLogin
                     .DatabaseNewerThanApplication = True
                 }
             End If
-            If Not SilaCloudRuntime.IsOnline Then
+            If Not VelratoCloudRuntime.IsOnline Then
                 SilaDatabaseSchemaUpdateService.EnsureDatabaseWritable(migrationRequest.ConnectionString)
             End If
             ' A remembered match skips EnsureMigrated entirely. The login's pooled connection
@@ -56,7 +56,7 @@ Partial Public Class FrmLogin
                     .UserMessage = "قاعدة البيانات محدثة."
                 }
             End If
-            If Not SilaCloudRuntime.IsOnline Then
+            If Not VelratoCloudRuntime.IsOnline Then
                 ' The recovery registry connection string is optional. Any failure building it is
                 ' swallowed and the migration runs without it.
                 Try
@@ -90,8 +90,8 @@ Partial Public Class FrmLogin
     End Function
 
     Private Function BuildItemMasterMigrationConnectionString() As String
-        If SilaCloudRuntime.IsOnline Then
-            Return SilaCloudRuntime.ConnectionString(SilaCloudRuntime.SelectedDatabase)
+        If VelratoCloudRuntime.IsOnline Then
+            Return VelratoCloudRuntime.ConnectionString(VelratoCloudRuntime.SelectedDatabase)
         End If
 
         ' The port is appended with SqlClient's comma syntax. For example, server "SRV" with port
@@ -114,7 +114,7 @@ Partial Public Class FrmLogin
 
     Private Function LoginPooledConnectionString(migrationConnectionString As String) As String
         Try
-            If SilaCloudRuntime.IsOnline OrElse OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing Then Return migrationConnectionString
+            If VelratoCloudRuntime.IsOnline OrElse OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing Then Return migrationConnectionString
             Dim pooledConnectionString As String = Convert.ToString(OBJ.SQLconn.ConnectionString)
             If String.IsNullOrWhiteSpace(pooledConnectionString) OrElse String.IsNullOrWhiteSpace(migrationConnectionString) Then
                 Return migrationConnectionString

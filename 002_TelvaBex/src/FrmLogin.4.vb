@@ -91,7 +91,7 @@ Partial Public Class FrmLogin
                 ' setup below.
                 Dim newerDatabase = MigrationResult.DatabaseNewerThanApplication
 
-                If MigrationResult.Status = SilaItemMasterMigrationStatus.Success _
+                If MigrationResult.Status = SilaItemMasterMigrationStartupStatus.Succeeded _
                    AndAlso MigrationResult.BackupUnavailable Then
                     ' When online, a missing backup is only traced and no dialog is shown.
                     If VelratoCloudRuntime.IsOnline Then
@@ -107,7 +107,7 @@ Partial Public Class FrmLogin
                     End If
                 End If
 
-                If MigrationResult.Status = SilaItemMasterMigrationStatus.Success AndAlso
+                If MigrationResult.Status = SilaItemMasterMigrationStartupStatus.Succeeded AndAlso
                    VelratoBranchMode.IsBranchDatabase Then
                     VelratoBranchMode.RecordProgramUpgrade(
                         OBJ.SQLconn.ConnectionString,
