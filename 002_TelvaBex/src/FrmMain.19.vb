@@ -321,7 +321,7 @@ Partial Public Class FrmMain
         End Try
         ' The 30-second idle delay applies when online or when the desk slimming setting is on. A
         ' failure reading that setting counts as off.
-        SilaWhatsAppWorkerLifecycle.DefaultMaxIdleDelay = If(SilaCloudRuntime.IsOnline OrElse DeskSlimmingAppliance, TimeSpan.FromSeconds(30), New TimeSpan?())
+        SilaWhatsAppWorkerLifecycle.DefaultMaxIdleDelay = If(VelratoCloudRuntime.IsOnline OrElse DeskSlimmingAppliance, TimeSpan.FromSeconds(30), New TimeSpan?())
         SilaWhatsAppQueueRepository.EnqueueCommitted = AddressOf SilaWhatsAppWorkerLifecycle.WakeAll
         LogoutTimer.Enabled = enabled
         ' These three timers stay off whether services are being enabled or disabled.
@@ -409,7 +409,7 @@ Partial Public Class FrmMain
         Try
             ' This runs only for a local (not online) connection, and any failure is ignored
             ' during exit.
-            If OBJ.SQLconn IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(OBJ.SQLconn.ConnectionString) AndAlso Not SilaCloudRuntime.IsOnline Then SilaPostingLocks.TryEnableReadCommittedSnapshot(OBJ.SQLconn.ConnectionString)
+            If OBJ.SQLconn IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(OBJ.SQLconn.ConnectionString) AndAlso Not VelratoCloudRuntime.IsOnline Then SilaPostingLocks.TryEnableReadCommittedSnapshot(OBJ.SQLconn.ConnectionString)
         Catch
         End Try
     End Sub

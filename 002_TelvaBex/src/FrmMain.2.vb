@@ -47,16 +47,16 @@ Partial Public Class FrmMain
     Private Sub UpdateTrialStatus()
         If _cloudTrialItem IsNot Nothing Then
             _cloudSwitchItem.Visibility = If(
-                SilaCloudRuntime.IsOnline,
+                VelratoCloudRuntime.IsOnline,
                 BarItemVisibility.Always,
                 BarItemVisibility.Never)
             _cloudSwitchItem.Enabled = Not _cloudSwitchBusy AndAlso
                 AuthenticatedSessionInitialized AndAlso
                 TelvaBexModule.OBJ.ToDec(TelvaBexModule.User, Nothing) <> 0 AndAlso
                 Not VelratoStartupCoordinator.IsCoordinatedStartup
-            TxtServerName.Visibility = If(SilaCloudRuntime.IsOnline, BarItemVisibility.Never, BarItemVisibility.Always)
-            TxtDataBaseName.Visibility = If(SilaCloudRuntime.IsOnline, BarItemVisibility.Never, BarItemVisibility.Always)
-            BarStaticItem5.Visibility = If(SilaCloudRuntime.IsOnline, BarItemVisibility.Never, BarItemVisibility.Always)
+            TxtServerName.Visibility = If(VelratoCloudRuntime.IsOnline, BarItemVisibility.Never, BarItemVisibility.Always)
+            TxtDataBaseName.Visibility = If(VelratoCloudRuntime.IsOnline, BarItemVisibility.Never, BarItemVisibility.Always)
+            BarStaticItem5.Visibility = If(VelratoCloudRuntime.IsOnline, BarItemVisibility.Never, BarItemVisibility.Always)
             Dim selected = SilaCloudRuntime.SelectedCloudCompany
             Dim cloudTrial = selected IsNot Nothing AndAlso selected.Features IsNot Nothing
             _cloudTrialItem.Visibility = If(
@@ -71,7 +71,7 @@ Partial Public Class FrmMain
             _cloudTrialItem.Caption = If(
                 selected Is Nothing,
                 "",
-                SilaCloudRuntime.Profile.CustomerName & " / " & selected.CompanyName & " — " & SilaCloudRuntime.TrialCaption(selected))
+                VelratoCloudRuntime.Profile.CustomerName & " / " & selected.CompanyName & " — " & SilaCloudRuntime.TrialCaption(selected))
         End If
     End Sub
     Private Sub OfflineWorkAttach()

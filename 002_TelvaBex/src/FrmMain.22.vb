@@ -280,7 +280,7 @@ Partial Public Class FrmMain
             ' is cached for this connection.
             Dim intervalMs As Integer = 300000   ' 5 min
             Try
-                If SilaCloudRuntime.IsOnline OrElse
+                If VelratoCloudRuntime.IsOnline OrElse
                        (OBJ IsNot Nothing AndAlso OBJ.SQLconn IsNot Nothing AndAlso
                         VelratoServiceJobClient.DeskSlimmingCachedOn(OBJ.SQLconn.ConnectionString)) Then
                     intervalMs = 900000   ' 15 min
@@ -405,7 +405,7 @@ Partial Public Class FrmMain
                 End Sub)
             ' The backup prompt appears only for a user-initiated close while not online.
             ' Automatic closes go straight to the history entry and exit.
-            If AutoClose = False AndAlso Not SilaCloudRuntime.IsOnline Then
+            If AutoClose = False AndAlso Not VelratoCloudRuntime.IsOnline Then
                 Dim msg, title As String
                 Dim response As DialogResult
                 msg = "هل تـريـد أخـذ نـسـخـة إحـتـياطـية قـبـل الـخـروج ؟"   ' Define message.

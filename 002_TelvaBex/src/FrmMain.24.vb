@@ -468,7 +468,7 @@ Partial Public Class FrmMain
         ' Only when the cloud runtime is offline does restore get a current-user context. The
         ' lambda is evaluated later and is false once this form is disposed or before the session
         ' is initialized.
-        If Not SilaCloudRuntime.IsOnline Then
+        If Not VelratoCloudRuntime.IsOnline Then
             ' The context is attached before the open-form search, so it is also set on a probe
             ' that ends up unused.
             backupForm.UseCurrentUserRestoreContext(Function() Not Me.IsDisposed AndAlso AuthenticatedSessionInitialized)

@@ -77,7 +77,7 @@ Partial Public Class FrmMain
     Private Async Sub SwitchCloudCompany(sender As Object, e As ItemClickEventArgs)
         ' The busy flag blocks a second click while the switch is awaiting.
         If _cloudSwitchBusy OrElse Not AuthenticatedSessionInitialized _
-            OrElse Not SilaCloudRuntime.IsOnline _
+            OrElse Not VelratoCloudRuntime.IsOnline _
             OrElse VelratoStartupCoordinator.IsCoordinatedStartup _
             OrElse OBJ.ToDec(User, Nothing) = 0 Then Exit Sub
         _cloudSwitchBusy = True
@@ -125,12 +125,12 @@ Partial Public Class FrmMain
         Try
             ' 60 s when online or slimming is cached, else 15 s. Branch profiles tighten this to 3
             ' s while failing, otherwise cap it at 10 s offline or 20 s online.
-            Dim interval = If(SilaCloudRuntime.IsOnline OrElse VelratoServiceJobClient.DeskSlimmingCachedOn(connectionString),
+            Dim interval = If(VelratoCloudRuntime.IsOnline OrElse VelratoServiceJobClient.DeskSlimmingCachedOn(connectionString),
                 60000, 15000)
-            If VelratoBranchProfileStore.HasAny() AndAlso Not SilaCloudRuntime.IsOnline Then
+            If VelratoBranchProfileStore.HasAny() AndAlso Not VelratoCloudRuntime.IsOnline Then
                 interval = If(_connectionHealthFailures > 0, 3000, Math.Min(interval, 10000))
             End If
-            If VelratoBranchProfileStore.HasAny() AndAlso SilaCloudRuntime.IsOnline Then
+            If VelratoBranchProfileStore.HasAny() AndAlso VelratoCloudRuntime.IsOnline Then
                 interval = If(_connectionHealthFailures > 0, 3000, Math.Min(interval, 20000))
             End If
             If _connectionHealthTimer IsNot Nothing AndAlso _connectionHealthTimer.Interval <> interval Then
@@ -202,7 +202,7 @@ Partial Public Class FrmMain
             ' streak.
             If IsDisposed OrElse connectionString <> OBJ.SQLconn.ConnectionString Then Exit Sub
             _connectionHealthFailures += 1
-            If _connectionHealthTimer IsNot Nothing AndAlso Not SilaCloudRuntime.IsOnline AndAlso
+            If _connectionHealthTimer IsNot Nothing AndAlso Not VelratoCloudRuntime.IsOnline AndAlso
                     VelratoBranchProfileStore.HasAny() AndAlso _connectionHealthTimer.Interval > 3000 Then
                 ' Restarting the timer makes the 3 s retry count from now instead of after the old
                 ' interval.

@@ -161,7 +161,7 @@ Partial Public Class FrmMain
             _systemAlertsRefreshSkippedWhileMinimized = False
             RefreshSystemAlertsBadgeAsync()
         End If
-        If Not SilaCloudRuntime.IsOnline AndAlso Not MainActivatedCheckRunning Then
+        If Not VelratoCloudRuntime.IsOnline AndAlso Not MainActivatedCheckRunning Then
             Dim activationCacheKey As String = VelratoSessionContext.Current.CacheKey
             Try
                 If OBJ.ToDec(User, Nothing) = 0 Then Exit Sub

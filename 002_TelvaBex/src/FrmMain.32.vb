@@ -185,14 +185,14 @@ Partial Public Class FrmMain
             Dim companyDb As String = lp.CompanyDatabase
             Dim returnConnectionString As String
             Dim registryConnectionString As String
-            If SilaCloudRuntime.IsOnlineBinding Then
+            If VelratoCloudRuntime.IsOnlineBinding Then
                 ' If authorization takes longer than 15 seconds it is cancelled. The resulting
                 ' exception reaches the outer Catch, which resets the return state.
                 Using reopenCancel As New Threading.CancellationTokenSource(TimeSpan.FromSeconds(15))
                     Await SilaCloudRuntime.AuthorizeCompanyOpenAsync(companyDb, reopenCancel.Token)
                 End Using
-                returnConnectionString = SilaCompanyLinkState.SessionConnectionString(SilaCloudRuntime.ConnectionString(companyDb), companyDb)
-                registryConnectionString = SilaCloudRuntime.ConnectionString(SilaCloudRuntime.Profile.RegistryDatabase)
+                returnConnectionString = SilaCompanyLinkState.SessionConnectionString(VelratoCloudRuntime.ConnectionString(companyDb), companyDb)
+                registryConnectionString = VelratoCloudRuntime.ConnectionString(VelratoCloudRuntime.Profile.RegistryDatabase)
             Else
                 returnConnectionString = VelratoConnectionSettings.OnlineCompanyConnectionString(companyDb, 15)
                 registryConnectionString = SilaBranchStartupIdentity.OnlineRegistryConnection()

@@ -158,7 +158,7 @@ Partial Public Class FrmMainDeviceServices
     ''' </summary>
     Private Shared Function ReadRegistryCompanies() As List(Of RegistryCompany)
         Try
-            If SilaCloudRuntime.IsOnline OrElse String.IsNullOrWhiteSpace(My.Settings.server_name) Then Return Nothing
+            If VelratoCloudRuntime.IsOnline OrElse String.IsNullOrWhiteSpace(My.Settings.server_name) Then Return Nothing
             Dim config As New VelratoServiceConnectionConfig With {
                 .ServerName = My.Settings.server_name,
                 .UserName = My.Settings.name_sa,

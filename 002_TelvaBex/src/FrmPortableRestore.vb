@@ -91,7 +91,7 @@ Partial Public Class FrmPortableRestore
     Private Sub AssertCurrentActivity()
         ' Online mode is refused. Database name and server are compared case-insensitively against
         ' the values captured at construction.
-        If SilaCloudRuntime.IsOnline OrElse
+        If VelratoCloudRuntime.IsOnline OrElse
             Not String.Equals(CStr(DataBaseName), currentDatabase, StringComparison.OrdinalIgnoreCase) OrElse
             Not String.Equals(
                 OBJ.SQLconn.DataSource,
