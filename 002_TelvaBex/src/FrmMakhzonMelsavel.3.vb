@@ -98,7 +98,7 @@ Partial Public Class FrmMakhzonMelsavel
             Dim caret = VelratoNumberFormat.Capture(connectionString)
             Dim formatVisibility As Func(Of Boolean) = Function() VelratoNumberFormat.IsVisible(caret)
             _reportFooterPresenter.ConfigureCapturedNumbers(caret, formatVisibility)
-            _reportNumberGrid = SilaNumberDisplayHooks.AttachGridCaptured(
+            _reportNumberGrid = VelratoNumberDisplayHooks.AttachGridCaptured(
                 Me,
                 GridView1,
                 connectionString,

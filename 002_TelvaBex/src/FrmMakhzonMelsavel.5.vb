@@ -43,7 +43,7 @@ Partial Public Class FrmMakhzonMelsavel
             Dim Txt2 As String = ""
             Dim SlahiaDate As String = GridView1.GetFocusedRowCellDisplayText(colSlahiaDate).ToString.Trim
 
-            Txt2 = "سعر البيع: " & SilaNumberDisplayHooks.LegacyCellText(GridView1, GridView1.FocusedRowHandle, colItemSar).ToString.Trim
+            Txt2 = "سعر البيع: " & VelratoNumberDisplayHooks.LegacyCellText(GridView1, GridView1.FocusedRowHandle, colItemSar).ToString.Trim
             ' The expiry line is added only while the expiry column is visible and this row has a
             ' date.
             If GridView1.Columns.ColumnByName(colSlahiaDate.Name).Visible AndAlso SlahiaDate <> "" Then

@@ -168,7 +168,7 @@ Partial Public Class FrmMojmalDakhl
                 Function() profitFooterNumbers.UsesAccountPrecision)
             ' Kmia is formatted as a quantity; the price, cost, commission, discount and profit
             ' fields are formatted as amounts.
-            _reportNumberGrid = SilaNumberDisplayHooks.AttachGridCaptured(
+            _reportNumberGrid = VelratoNumberDisplayHooks.AttachGridCaptured(
                 Me, GridView1, formattingConnString,
                 Function() OBJ.SQLconn.ConnectionString,
                 New Dictionary(Of String, VelratoNumberKind)(
