@@ -9,7 +9,7 @@ Partial Public Class FrmMarbleEditor
     Inherits XtraForm
 
     Private _catalog As New VelratoMarbleCatalog
-    Private ReadOnly _cutOptions As New List(Of VelratoMarbleCutWageOption)
+    Private _cutOptions As New List(Of VelratoMarbleCutWageOption)
 
     Public Property BaseCurrencyName As String = "العملة الأساسية"
 
