@@ -192,7 +192,7 @@ Public Class FrmMarbleWorkerStatement
         ' A supplied PrintStatement takes precedence. Otherwise the grid is previewed with totals
         ' computed here.
         If PrintStatement IsNot Nothing Then
-            PrintStatement(TryCast(GridControlStatement.DataSource, DataTable),
+            PrintStatement.Invoke(TryCast(GridControlStatement.DataSource, DataTable),
                     CLng(OBJ.ToDec(WorkerID.Text, Nothing)), WorkerName.Text,
                     PeriodFrom.DateTime.Date, PeriodTo.DateTime.Date)
         Else
@@ -223,7 +223,7 @@ Public Class FrmMarbleWorkerStatement
         If Not EnsureCurrentMarbleAuthorization() Then Return
         Dim technicianID = CLng(OBJ.ToDec(WorkerID.Text, Nothing))
         If _authorized AndAlso technicianID > 0 AndAlso OpenTechnicianAccount IsNot Nothing Then
-            OpenTechnicianAccount(technicianID)
+            OpenTechnicianAccount.Invoke(technicianID)
         End If
     End Sub
     ''' <summary>
