@@ -168,7 +168,7 @@ Partial Public Class FrmMain
     Private Sub ConfigureProductBranding()
         ' If the product name matches neither brand, the images and help item keep their current
         ' state.
-        If String.Equals(SystemTypeName, SilaName, StringComparison.OrdinalIgnoreCase) Then
+        If String.Equals(SystemTypeName, VelratoName, StringComparison.OrdinalIgnoreCase) Then
             PictureSideLogo.Image = BrandImage("Sila_Logo_Side", Function() My.Resources.Sila_Logo_Side, False)
             PictureEditLogo.Image = BrandImage("Sila_BG", Function() My.Resources.Sila_BG, True)
             PictureBoxQR.Image = BrandImage("Sila_WhatsApp_QRCode", Function() My.Resources.Sila_WhatsApp_QRCode, False)
@@ -268,7 +268,7 @@ Partial Public Class FrmMain
             ' The workspace is used only for the Sila product. Any other product gets the classic
             ' shell whatever mode is requested.
             UseSilaWorkspace = mode = SilaMainShellMode.Workspace AndAlso _
-                               String.Equals(SystemTypeName, SilaName, StringComparison.OrdinalIgnoreCase)
+                               String.Equals(SystemTypeName, VelratoName, StringComparison.OrdinalIgnoreCase)
             LoadUserTheme()
             InitializeCrmNavigation()
             SetUserRole(User)

@@ -106,9 +106,9 @@ Partial Public Class FrmMain
     End Sub
     Public Sub ApplyMainShellMode()
         If pnlNewShell Is Nothing Then Return
-        ' Workspace mode is forced off unless the system type name equals SilaName, ignoring case,
+        ' Workspace mode is forced off unless the system type name equals VelratoName, ignoring case,
         ' whatever UseSilaWorkspace was set to.
-        If Not String.Equals(CStr(SystemTypeName), CStr(SilaName), StringComparison.OrdinalIgnoreCase) Then
+        If Not String.Equals(CStr(SystemTypeName), CStr(VelratoName), StringComparison.OrdinalIgnoreCase) Then
             UseSilaWorkspace = False
         End If
         If Not UseSilaWorkspace Then

@@ -39,9 +39,9 @@ Partial Public Class FrmMain
                 End If
             Next
             If lines.Count = 0 Then Exit Function
-            SilaOfflineDialogs.NoticeOne(Me, "مستندات كانت مفتوحة عند الانقطاع",
+            VelratoOfflineDialogs.NoticeOne(Me, "مستندات كانت مفتوحة عند الانقطاع",
                 String.Join(Environment.NewLine, lines),
-                SilaOfflineDialogs.DialogIcon.Information)
+                VelratoOfflineDialogs.DialogIcon.Information)
             ' Acknowledge only after the dialog returns in the same session, so unseen notes stay
             ' unacknowledged and reappear.
             If IsDisposed OrElse Not ReferenceEquals(runtimeSession, VelratoSessionContext.Current) Then Exit Function

@@ -17,7 +17,7 @@ Partial Public Class FrmMain
         Dim opened As Boolean
         Try
             If SilaBranchFallback.SaveInProgress() Then
-                SilaOfflineDialogs.NoticeOne(Me, "العمل على الفرع", "يجري حفظ مستند الآن. أعد المحاولة بعد لحظات.", SilaOfflineDialogs.DialogIcon.Information)
+                VelratoOfflineDialogs.NoticeOne(Me, "العمل على الفرع", "يجري حفظ مستند الآن. أعد المحاولة بعد لحظات.", VelratoOfflineDialogs.DialogIcon.Information)
                 Return
             End If
 
@@ -25,7 +25,7 @@ Partial Public Class FrmMain
             Try
                 targetConn = Await SilaBranchFallback.OpenSwitchTargetAsync(dbPath, 5)
             Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
-                SilaOfflineDialogs.NoticeOne(Me, "العمل على الفرع", "تعذر الوصول إلى نسخة الفرع. تأكد من تشغيل جهاز الفرع ثم اضغط على سطر الحالة للمحاولة مرة أخرى.", SilaOfflineDialogs.DialogIcon.Information)
+                VelratoOfflineDialogs.NoticeOne(Me, "العمل على الفرع", "تعذر الوصول إلى نسخة الفرع. تأكد من تشغيل جهاز الفرع ثم اضغط على سطر الحالة للمحاولة مرة أخرى.", VelratoOfflineDialogs.DialogIcon.Information)
                 Return
             End Try
             Dim branchConn As SqlConnection = targetConn
@@ -56,7 +56,7 @@ Partial Public Class FrmMain
                                                             End Try
                                                         End Function)
             If identityMismatch Then
-                SilaOfflineDialogs.NoticeOne(Me, "العمل على الفرع", "نسخة الفرع على هذا الجهاز لا تخص هذه الشركة، فلن نفتحها. انتظر عودة الاتصال ثم أعد «تجهيز العمل دون اتصال».", SilaOfflineDialogs.DialogIcon.Warning)
+                VelratoOfflineDialogs.NoticeOne(Me, "العمل على الفرع", "نسخة الفرع على هذا الجهاز لا تخص هذه الشركة، فلن نفتحها. انتظر عودة الاتصال ثم أعد «تجهيز العمل دون اتصال».", VelratoOfflineDialogs.DialogIcon.Warning)
                 Return
             End If
             ' The awaits above give the link time to recover. If neither flag still reports the
@@ -73,7 +73,7 @@ Partial Public Class FrmMain
             ' Passes True with the branch profile; the return path passes False with Nothing.
             opened = Await VelratoStartupCoordinator.SwitchSessionConnection(Me, SilaBranchStartupIdentity.OnlineRegistryConnection(), lp.CompanyDatabase, Function() SilaBranchSession.LoadCenaAsync(branchConn, lp.CompanyDatabase), branchServer, True, lp)
             If Not opened AndAlso Not IsDisposed AndAlso Not VelratoStartupCoordinator.IsFinalExitRequested AndAlso Not VelratoStartupCoordinator.LastSwitchMissingIdentity Then
-                SilaOfflineDialogs.NoticeOne(Me, "العمل على الفرع", "تعذر الانتقال إلى الفرع الآن. اضغط على سطر الحالة للمحاولة مرة أخرى.", SilaOfflineDialogs.DialogIcon.Information)
+                VelratoOfflineDialogs.NoticeOne(Me, "العمل على الفرع", "تعذر الانتقال إلى الفرع الآن. اضغط على سطر الحالة للمحاولة مرة أخرى.", VelratoOfflineDialogs.DialogIcon.Information)
             End If
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             Trace.TraceWarning("SILA_BRANCH_SWITCH_FAILED " & ex.GetType().Name)
@@ -145,7 +145,7 @@ Partial Public Class FrmMain
             End If
             If SilaBranchFallback.SaveInProgress() OrElse SilaBranchFallback.AnyDocumentDirty(Me) Then
                 Trace.TraceInformation("SILA_BRANCH_RETURN_BLOCKED saving=" & SilaBranchFallback.SaveInProgress().ToString() & " dirty=" & SilaBranchFallback.AnyDocumentDirty(Me).ToString())
-                SilaOfflineDialogs.NoticeOne(Me, "العودة إلى العمل المتصل", "أغلق المستندات المفتوحة أو احفظها ثم أعد المحاولة.", SilaOfflineDialogs.DialogIcon.Information)
+                VelratoOfflineDialogs.NoticeOne(Me, "العودة إلى العمل المتصل", "أغلق المستندات المفتوحة أو احفظها ثم أعد المحاولة.", VelratoOfflineDialogs.DialogIcon.Information)
                 _branchReturnAsked = False
                 Return
             End If
@@ -219,7 +219,7 @@ Partial Public Class FrmMain
             ' already open.
             If SilaBranchFallback.SaveInProgress() OrElse SilaBranchFallback.AnyDocumentDirty(Me) OrElse
                Not SilaCompanyNavigation.CloseBusinessForms(Me, My.Forms.FrmChoseCombany) Then
-                SilaOfflineDialogs.NoticeOne(Me, "العودة إلى العمل المتصل", "أغلق المستندات المفتوحة أو احفظها ثم أعد المحاولة.", SilaOfflineDialogs.DialogIcon.Information)
+                VelratoOfflineDialogs.NoticeOne(Me, "العودة إلى العمل المتصل", "أغلق المستندات المفتوحة أو احفظها ثم أعد المحاولة.", VelratoOfflineDialogs.DialogIcon.Information)
                 _branchReturnAsked = False
                 Return
             End If
@@ -238,9 +238,9 @@ Partial Public Class FrmMain
                 ' starts again from zero.
                 If VelratoConnectionSettings.LocalCopyActive Then
                     SilaBranchFallback.ResetReturnCounter()
-                    SilaOfflineDialogs.NoticeOne(Me, "العودة إلى العمل المتصل", "تعذرت العودة إلى الشركة الآن. تكمل العمل على الفرع، وسنسألك عن العودة مرة أخرى حين يستقر الاتصال.", SilaOfflineDialogs.DialogIcon.Information)
+                    VelratoOfflineDialogs.NoticeOne(Me, "العودة إلى العمل المتصل", "تعذرت العودة إلى الشركة الآن. تكمل العمل على الفرع، وسنسألك عن العودة مرة أخرى حين يستقر الاتصال.", VelratoOfflineDialogs.DialogIcon.Information)
                 Else
-                    SilaOfflineDialogs.NoticeOne(Me, "العودة إلى العمل المتصل", "تعذرت العودة إلى الشركة الآن. اختر الشركة من القائمة وادخل من جديد.", SilaOfflineDialogs.DialogIcon.Information)
+                    VelratoOfflineDialogs.NoticeOne(Me, "العودة إلى العمل المتصل", "تعذرت العودة إلى الشركة الآن. اختر الشركة من القائمة وادخل من جديد.", VelratoOfflineDialogs.DialogIcon.Information)
                 End If
             End If
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException

@@ -70,9 +70,9 @@ Partial Public Class FrmMain
         ' still refuses while documents are dirty, and says why.
         If _branchSwitchBusy OrElse Not VelratoConnectionSettings.LocalCopyActive Then Exit Sub
         If SilaBranchFallback.AnyDocumentDirty(Me) Then
-            SilaOfflineDialogs.NoticeOne(Me, "العودة إلى العمل المتصل",
+            VelratoOfflineDialogs.NoticeOne(Me, "العودة إلى العمل المتصل",
                                          "أغلق المستندات المفتوحة أو احفظها ثم أعد المحاولة.",
-                                         SilaOfflineDialogs.DialogIcon.Information)
+                                         VelratoOfflineDialogs.DialogIcon.Information)
             Exit Sub
         End If
         If SilaBranchFallback.AskReturnOnline(Me) Then ReturnOnlineAsync()
@@ -541,7 +541,7 @@ Partial Public Class FrmMain
     Friend Sub BeginWorkspaceLoginPresentation()
 
         If IsDisposed OrElse Disposing OrElse Not Visible OrElse Not IsHandleCreated Then Exit Sub
-        If Not String.Equals(CStr(TelvaBexModule.SystemTypeName), CStr(TelvaBexModule.SilaName), StringComparison.OrdinalIgnoreCase) Then Exit Sub
+        If Not String.Equals(CStr(TelvaBexModule.SystemTypeName), CStr(TelvaBexModule.VelratoName), StringComparison.OrdinalIgnoreCase) Then Exit Sub
         If VelratoMainShellModeResolver.Resolve() <> SilaMainShellMode.Workspace Then Exit Sub
         ' An existing presentation is reused unless it has been disposed.
         If _workspaceStartupPresentation Is Nothing OrElse _workspaceStartupPresentation.IsDisposed Then
