@@ -365,8 +365,8 @@ Friend NotInheritable Class SilaMarbleTools
                     ' table the view keeps or replaces.
                     report.Bind(table.Copy(), header, SilaMarbleRuntime.CanViewWages())
                     Dim numberContext = VelratoNumberFormat.Capture(context.Connection)
-                    SilaNumberDisplayHooks.BindOutput(report, New SilaNumberDisplayHooks.OutputContext(numberContext, Nothing, Nothing))
-                    SilaNumberDisplayHooks.PrepareBound(report)
+                    VelratoNumberDisplayHooks.BindOutput(report, New VelratoNumberDisplayHooks.OutputContext(numberContext, Nothing, Nothing))
+                    VelratoNumberDisplayHooks.PrepareBound(report)
                     report.CreateDocument()
                     viewer.DocumentTitel = "كشف مصنعيات الفني - " : viewer.DocumentNo = technicianName
                     viewer.docViewer.DocumentSource = report : viewer.docViewer.Refresh()
@@ -512,6 +512,6 @@ Friend NotInheritable Class SilaMarbleTools
 
     Friend Shared Sub ShowError(owner As Form, ex As Exception)
         ' Always traced. The dialog is shown only while the owner is still alive.
-        TraceError(ex) : If owner IsNot Nothing AndAlso Not owner.IsDisposed AndAlso Not owner.Disposing Then FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "SilaMarbleTools.ShowError", owner, ex.Message, MessageBoxIcon.Exclamation, "")
+        TraceError(ex) : If owner IsNot Nothing AndAlso Not owner.IsDisposed AndAlso Not owner.Disposing Then FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "SilaMarbleTools.ShowError", owner, ex.Message, MessageBoxIcon.Exclamation, "")
     End Sub
 End Class

@@ -230,8 +230,8 @@ Public NotInheritable Class SilaNumberGlobalHooks
             AddHandler view.CustomColumnDisplayText, AddressOf HideBalanceCell
         End If
         ' Forms with their own column-specific presentation retain control.
-        If SilaNumberDisplayHooks.IsGridAttached(view) Then Return
-        SilaNumberDisplayHooks.AttachGridCaptured(owner, view, source, Function() CurrentSource(), Fields, snapshot, Nothing, Nothing)
+        If VelratoNumberDisplayHooks.IsGridAttached(view) Then Return
+        VelratoNumberDisplayHooks.AttachGridCaptured(owner, view, source, Function() CurrentSource(), Fields, snapshot, Nothing, Nothing)
     End Sub
 
     Private Shared Function CurrentSource() As String

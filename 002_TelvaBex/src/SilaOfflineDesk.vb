@@ -387,8 +387,8 @@ Friend NotInheritable Class SilaOfflineDesk
     Public Shared LicenceRefusalNotice As Action(Of String) = AddressOf ShowLicenceRefusal
 
     Private Shared Sub ShowLicenceRefusal(line As String)
-        TelvaBex.SilaOfflineDialogs.NoticeOne(Nothing, "العمل دون اتصال", line,
-            TelvaBex.SilaOfflineDialogs.DialogIcon.Information)
+        TelvaBex.VelratoOfflineDialogs.NoticeOne(Nothing, "العمل دون اتصال", line,
+            TelvaBex.VelratoOfflineDialogs.DialogIcon.Information)
     End Sub
 
     ''' <summary>Send a signed-in user into the offline desk.</summary>
@@ -408,9 +408,9 @@ Friend NotInheritable Class SilaOfflineDesk
         End If
         ' The offline desk's forms are not part of this edition; only a notice
         ' is shown.
-        TelvaBex.SilaOfflineDialogs.NoticeOne(Nothing, "العمل دون اتصال",
+        TelvaBex.VelratoOfflineDialogs.NoticeOne(Nothing, "العمل دون اتصال",
             "شاشات العمل دون اتصال غير مثبتة في هذه النسخة.",
-            TelvaBex.SilaOfflineDialogs.DialogIcon.Information)
+            TelvaBex.VelratoOfflineDialogs.DialogIcon.Information)
     End Sub
 
 #End Region

@@ -535,7 +535,7 @@ Public NotInheritable Class SilaOfflinePrinting
         report.PrintingSystem.ShowMarginsWarning = False
         ' Only paper reports get the bound-number preparation; tickets go through
         ' PrepareTicket instead.
-        SilaNumberDisplayHooks.PrepareBound(report)
+        VelratoNumberDisplayHooks.PrepareBound(report)
     End Sub
 
     Private Shared Sub PrepareTicket(report As XtraReport)
@@ -584,7 +584,7 @@ Public NotInheritable Class SilaOfflinePrinting
         ' own formats.
         If format Is Nothing Then Return
         If kind = "receipt.collection" Then
-            SilaNumberDisplayHooks.BindOutput(report, New SilaNumberDisplayHooks.OutputContext(format, Nothing, Nothing))
+            VelratoNumberDisplayHooks.BindOutput(report, New VelratoNumberDisplayHooks.OutputContext(format, Nothing, Nothing))
         Else
             Dim itemRates = New Dictionary(Of String, Decimal)()
             ' FinalAlsafy comes from the first row only. When the column is missing or null
@@ -593,8 +593,8 @@ Public NotInheritable Class SilaOfflinePrinting
                data.Rows.Count > 0 AndAlso Not data.Rows(0).IsNull("CurrFatoraAlsafy") Then
                 itemRates("FinalAlsafy") = Convert.ToDecimal(data.Rows(0)("CurrFatoraAlsafy"), Globalization.CultureInfo.InvariantCulture)
             End If
-            SilaNumberDisplayHooks.BindOutput(report,
-                New SilaNumberDisplayHooks.OutputContext(format, itemRates, New String() {"FatoraPCs"}))
+            VelratoNumberDisplayHooks.BindOutput(report,
+                New VelratoNumberDisplayHooks.OutputContext(format, itemRates, New String() {"FatoraPCs"}))
         End If
     End Sub
 

@@ -35,7 +35,7 @@ Partial Public Module SilaPayrollService
         If sqlError.Trim() <> "" Then
             _schemaEnsured = False
             If showMessage Then
-                FrmSilaErrorDetails.ShowOpaqueFailure(
+                FrmVelratoErrorDetails.ShowOpaqueFailure(
                     "تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
                     "لم يتم تجهيز جداول المرتبات. تفاصيل الخطأ:" & Environment.NewLine & sqlError,
                     "SilaPayrollService.EnsurePayrollSchemaReady",

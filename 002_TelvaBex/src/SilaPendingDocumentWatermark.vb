@@ -52,7 +52,7 @@ Public NotInheritable Class SilaPendingDocumentWatermark
         grid.Invalidate()
         ' Also refresh the form's document-state label, so
         ' committing/voiding flips the grid watermark AND relabels the form.
-        SilaDocumentStateMark.RefreshForm(grid.FindForm())
+        VelratoDocumentStateMark.RefreshForm(grid.FindForm())
     End Sub
 
     ''' <summary>يفحص ما إذا كان <paramref name="grid"/> مرتبطاً ويُقيّم الـ
@@ -89,15 +89,15 @@ Public NotInheritable Class SilaPendingDocumentWatermark
         If Not pending Then Return
         ' Paint only when the form's document-state mark layer is NOT attached —
         ' otherwise the layer handles it (no duplicated inside/back painters).
-        If SilaDocumentStateMark.IsAttached(grid.FindForm()) Then Return
-        Draw(e.Graphics, grid.ClientRectangle, DefaultText, SilaDocumentStateMark.StateColor("معلق"))
+        If VelratoDocumentStateMark.IsAttached(grid.FindForm()) Then Return
+        Draw(e.Graphics, grid.ClientRectangle, DefaultText, VelratoDocumentStateMark.StateColor("معلق"))
     End Sub
 
     ''' <summary>نفس المنطق بدون binding grid (لClickit / UserControls مخصصة).
     ''' يرسم على <paramref name="bounds"/> باستخدام <paramref name="text"/>
     ''' التي تُمرّر مع font/colors ثابتة يمكن تغييرها في المستقبل.</summary>
     Public Shared Sub Draw(ByVal graphics As Graphics, ByVal bounds As Rectangle, ByVal text As String)
-        Draw(graphics, bounds, text, SilaDocumentStateMark.StateColor("معلق"))
+        Draw(graphics, bounds, text, VelratoDocumentStateMark.StateColor("معلق"))
     End Sub
 
     Public Shared Sub Draw(ByVal graphics As Graphics, ByVal bounds As Rectangle, ByVal text As String, ByVal tint As Color)

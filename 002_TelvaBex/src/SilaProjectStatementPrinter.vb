@@ -42,8 +42,8 @@ Public NotInheritable Class SilaProjectStatementPrinter
         ' across midnight.
         Dim today = Date.Today
         report.DataSource = VelratoProjectNumberOutput.ApplySections(VelratoProjectStatementService.BuildReportSections(statement, today), statement, today, numberFormats)
-        SilaNumberDisplayHooks.BindOutput(report, New SilaNumberDisplayHooks.OutputContext(numberFormats, Nothing, Nothing))
-        SilaNumberDisplayHooks.PrepareBound(report)
+        VelratoNumberDisplayHooks.BindOutput(report, New VelratoNumberDisplayHooks.OutputContext(numberFormats, Nothing, Nothing))
+        VelratoNumberDisplayHooks.PrepareBound(report)
         Return report
     End Function
 

@@ -145,8 +145,8 @@ Public NotInheritable Class SilaReceiptDetailPdfExporter
 
         ' Number display hooks are bound after the parameters are filled and before
         ' CreateDocument, so they apply to the generated pages.
-        SilaNumberDisplayHooks.BindOutput(report, New SilaNumberDisplayHooks.OutputContext(numberFormats, Nothing, Nothing))
-        SilaNumberDisplayHooks.PrepareBound(report)
+        VelratoNumberDisplayHooks.BindOutput(report, New VelratoNumberDisplayHooks.OutputContext(numberFormats, Nothing, Nothing))
+        VelratoNumberDisplayHooks.PrepareBound(report)
 
         ' AutoFitToPagesWidth can only be set once CreateDocument has built the document. If
         ' setting it fails, the document is still exported at its designed width.
@@ -183,7 +183,7 @@ Public NotInheritable Class SilaReceiptDetailPdfExporter
         SetReportParameter(report, "TreeName", accountSide.MainAccountName, applied)
         SetReportParameter(report, "TreeName2", accountSide.CounterAccountName, applied)
         ' The amount in words is empty for a zero amount or when the conversion throws.
-        SetReportParameter(report, "CharTotal", SilaNumberDisplayHooks.AmountWords(numberFormats, ReadDecimal(receiptRow, "CurrEsalAlQema"), currencyName, "جزء",
+        SetReportParameter(report, "CharTotal", VelratoNumberDisplayHooks.AmountWords(numberFormats, ReadDecimal(receiptRow, "CurrEsalAlQema"), currencyName, "جزء",
             Function(v As Decimal, n As String, p As String) BuildArabicAmountWords(v, n)), applied)
         SetReportParameter(report, "FatoraNote", ReadText(receiptRow, "EsalNote"), applied)
         SetReportParameter(report, "FatoraPCs", "", applied)

@@ -215,7 +215,7 @@ Public NotInheritable Class SilaReceiptLifecycle
                     ' otherwise it would load over a different document.
                     If source = OBJ.SQLconn.ConnectionString AndAlso captureId = id() AndAlso captureSheet = sheet() Then reload()
                 Catch ex As Exception
-                    FrmSilaErrorDetails.ShowFailure("تعذر تأكيد تغيير حالة الإيصال. أعد تحميله قبل تكرار العملية.", ex, "Receipt.State", owner, "", "")
+                    FrmVelratoErrorDetails.ShowFailure("تعذر تأكيد تغيير حالة الإيصال. أعد تحميله قبل تكرار العملية.", ex, "Receipt.State", owner, "", "")
                 Finally
                     active = False
                     refresh()

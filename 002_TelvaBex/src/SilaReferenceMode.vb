@@ -113,7 +113,7 @@ Public NotInheritable Class SilaReferenceMode
     End Property
 
     Private Shared Sub ShowNotice(line As String)
-        Call SilaOfflineDialogs.NoticeOne(Nothing, NoticeCaption, line, SilaOfflineDialogs.DialogIcon.Information)
+        Call VelratoOfflineDialogs.NoticeOne(Nothing, NoticeCaption, line, VelratoOfflineDialogs.DialogIcon.Information)
     End Sub
 
     ''' <summary>يفعّل الوضع مرة واحدة؛ يُعيد False إذا كان مفعّلاً من قبل.</summary>

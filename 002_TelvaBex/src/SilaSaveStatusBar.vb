@@ -303,7 +303,7 @@ Public Partial Class SilaSaveStatusBar
         Dim boundTitle = ReadText(RecordTitleControlName)
         ' Title falls back from the bound control to the form text, then to the owner text.
         Dim title = If(String.IsNullOrWhiteSpace(boundTitle), If(_form Is Nothing, _owner.Text, _form.Text), boundTitle)
-        Dim stateWord = If(RecordState Is Nothing, If(_form Is Nothing, "", SilaDocumentStateMark.CurrentDocumentWord(_form)), RecordState())
+        Dim stateWord = If(RecordState Is Nothing, If(_form Is Nothing, "", VelratoDocumentStateMark.CurrentDocumentWord(_form)), RecordState())
         StatusText.Text = _state.Describe(title, ReadText(RecordNumberControlName), stateWord, IsSettings)
         If _calmNote.Length > 0 AndAlso _calmNoteKey.Length > 0 AndAlso String.Equals(RecordKey(), _calmNoteKey, StringComparison.Ordinal) Then StatusText.Text &= "   |   " & _calmNote
         If Not _state.IsDirty AndAlso ExternalUnsavedChanges IsNot Nothing AndAlso ExternalUnsavedChanges() Then StatusText.Text &= "   |   تعديلات غير محفوظة"

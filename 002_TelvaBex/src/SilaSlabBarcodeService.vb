@@ -536,7 +536,7 @@ Public NotInheritable Class SilaSlabBarcodeService
     End Function
 
     ''' <summary>
-    ''' Loads the item header and the slab lines of one item for SilaSlabAreaLogic.Build. Only
+    ''' Loads the item header and the slab lines of one item for VelratoSlabAreaLogic.Build. Only
     ''' rows with a pack are included, ordered by BarcodeID.
     ''' </summary>
     Public Shared Function LoadItemStatement(itemId As Long) As VelratoSlabItemStatement

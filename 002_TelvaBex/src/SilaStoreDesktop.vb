@@ -24,7 +24,7 @@ Public NotInheritable Class SilaStoreDesktop
             ' SQL failures show their SQL error number, and other failures show their message. The
             ' exception is handled here and never rethrown, so the caller continues after the
             ' dialog.
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "SilaStoreDesktop.TryAction", Nothing, If(TypeOf ex Is SqlException, "تعذر تنفيذ العملية في قاعدة البيانات. رمز SQL: " + CType(ex, SqlException).Number.ToString(), ex.Message), Windows.Forms.MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "SilaStoreDesktop.TryAction", Nothing, If(TypeOf ex Is SqlException, "تعذر تنفيذ العملية في قاعدة البيانات. رمز SQL: " + CType(ex, SqlException).Number.ToString(), ex.Message), Windows.Forms.MessageBoxIcon.Warning, "")
         End Try
     End Sub
     Public Shared Function Button(ByVal command As SilaStoreAction, ByVal action As Action) As DevExpress.XtraEditors.SimpleButton

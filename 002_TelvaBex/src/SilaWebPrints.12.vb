@@ -302,7 +302,7 @@ Partial Public NotInheritable Class SilaWebPrints
                 link.CreateDocument()
                 ' The state word is applied after the document exists so that it reaches the
                 ' generated pages. An empty word is passed when the document is not pending.
-                SilaDocumentStateMark.ApplyPrintingWord(printer, If(pending, "معلق", ""))
+                VelratoDocumentStateMark.ApplyPrintingWord(printer, If(pending, "معلق", ""))
                 Using outer As New MemoryStream()
                     printer.ExportToPdf(outer)
                     Return outer.ToArray()

@@ -357,7 +357,7 @@ Partial Public NotInheritable Class SilaWebPrints
         If signPath <> "" Then SetVisible(report, "XrLabelUserSing", False)
     End Sub
 
-    ' Stamps the cancelled / deferred / posted word via SilaDocumentStateMark.
+    ' Stamps the cancelled / deferred / posted word via VelratoDocumentStateMark.
     Private Shared Sub ApplyDocumentState(report As XtraReport, cs As String, table As String, idColumn As String, sheet As Long, document As Long)
         ' Only these two table/column pairs are accepted, because both names are concatenated into
         ' the SQL text below rather than passed as parameters.
@@ -368,7 +368,7 @@ Partial Public NotInheritable Class SilaWebPrints
         Dim state = FirstRow(cs, "SELECT a.Del,a.DocumentWait,ISNULL(n.QaidDon,0) AS QaidDon FROM dbo." & table & " a LEFT JOIN dbo.TblQaidNo n ON n.QaidID=a.QaidID WHERE a.DocumentType=@s AND a." & idColumn & "=@id", "@s", sheet, "@id", document)
         ' No matching document means no state word is stamped.
         If state Is Nothing Then Return
-        SilaDocumentStateMark.ApplyReportWord(report, SilaDocumentStateMark.SelectWord(Num(state, "Del") = 1, Num(state, "QaidDon") <> 0, Num(state, "DocumentWait") = 1))
+        VelratoDocumentStateMark.ApplyReportWord(report, VelratoDocumentStateMark.SelectWord(Num(state, "Del") = 1, Num(state, "QaidDon") <> 0, Num(state, "DocumentWait") = 1))
     End Sub
 
     Private Shared Function InvoiceAmountsAllowed(user As PrintUser) As Boolean
@@ -402,13 +402,13 @@ Partial Public NotInheritable Class SilaWebPrints
     End Function
 
     Private Shared Function NumberAmountInWords(formats As VelratoNumberFormat.Snapshot, amount As Decimal, currency As String) As String
-        Return SilaNumberDisplayHooks.AmountWords(formats, amount, currency, "جزء", Function(value, name, part) AmountInWords(value, name))
+        Return VelratoNumberDisplayHooks.AmountWords(formats, amount, currency, "جزء", Function(value, name, part) AmountInWords(value, name))
     End Function
 
     ' Binds the tenant number format and amount words to the report, then
     ' exports it as PDF.
     Private Shared Function ExportNumberPdf(report As XtraReport, formats As VelratoNumberFormat.Snapshot, Optional raw As IDictionary(Of String, Decimal) = Nothing, Optional literals As IEnumerable(Of String) = Nothing) As Byte()
-        SilaNumberDisplayHooks.BindOutput(report, New SilaNumberDisplayHooks.OutputContext(formats, raw, literals))
+        VelratoNumberDisplayHooks.BindOutput(report, New VelratoNumberDisplayHooks.OutputContext(formats, raw, literals))
         Return ExportPdf(report)
     End Function
 
@@ -434,7 +434,7 @@ Partial Public NotInheritable Class SilaWebPrints
     End Function
 
     Private Shared Function ExportPdf(report As XtraReport) As Byte()
-        SilaNumberDisplayHooks.PrepareBound(report)
+        VelratoNumberDisplayHooks.PrepareBound(report)
         report.CreateDocument()
         ' Fit the report to the page width.
         report.PrintingSystem.Document.AutoFitToPagesWidth = 1
