@@ -450,7 +450,7 @@ Public NotInheritable Class SilaOutputProjector
 
     Private Shared Function IsInvoiceBatchSendAllConfirmed(plan As SilaQueryPlan) As Boolean
         If plan Is Nothing OrElse plan.Filters Is Nothing Then Return False
-        For Each filter In plan.Filters
+        For Each filter As VelratoPlanFilter In plan.Filters
             If filter Is Nothing Then Continue For
             If String.Equals(If(filter.Field, ""), "_invoice_batch_send_all", StringComparison.OrdinalIgnoreCase) AndAlso
                String.Equals(If(filter.Value, ""), "true", StringComparison.OrdinalIgnoreCase) Then
@@ -470,7 +470,7 @@ Public NotInheritable Class SilaOutputProjector
 
     Private Shared Function HasPlanFlag(plan As SilaQueryPlan, fieldName As String) As Boolean
         If plan Is Nothing OrElse plan.Filters Is Nothing Then Return False
-        For Each filter In plan.Filters
+        For Each filter As VelratoPlanFilter In plan.Filters
             If filter Is Nothing Then Continue For
             If String.Equals(If(filter.Field, ""), fieldName, StringComparison.OrdinalIgnoreCase) AndAlso
                String.Equals(If(filter.Value, ""), "true", StringComparison.OrdinalIgnoreCase) Then

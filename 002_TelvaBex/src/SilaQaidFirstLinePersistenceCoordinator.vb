@@ -58,7 +58,7 @@ Friend Class SilaQaidFirstLineCommitResult
     ''' Null arguments become empty strings, so a failure never carries a null ErrorCode,
     ''' ErrorMessage or FocusField. The ids stay 0 and PersistedLine stays Nothing.
     ''' </summary>
-    Public Shared Function Failure(code As String, message As String, Optional focusField As String = "") As SilaQaidFirstLineCommitResult
+    Public Shared Function Failure(code As String, Optional message As String = "", Optional focusField As String = "") As SilaQaidFirstLineCommitResult
         Return New SilaQaidFirstLineCommitResult With {
             .Succeeded = False,
             .ErrorCode = If(code, ""),
@@ -133,7 +133,7 @@ Friend Class SilaQaidBatchCommitResult
     ''' </summary>
     Public Shared Function Failure(lineIndex As Integer,
                                    code As String,
-                                   message As String,
+                                   Optional message As String = "",
                                    Optional focusField As String = "") As SilaQaidBatchCommitResult
         Return New SilaQaidBatchCommitResult With {
             .Succeeded = False,

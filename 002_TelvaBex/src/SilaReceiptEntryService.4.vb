@@ -164,10 +164,10 @@ Partial Public NotInheritable Class SilaReceiptEntryService
     Private Shared Function IsReceiptCreateRequest(text As String) As Boolean
         Dim raw = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
         If raw <> "" AndAlso
-           Not VelratoCanonicalTerms.ContainsAny(raw, "حركة", "تقرير", "كشف", "اطبع", "طباعة", "طباعه") Then
-            Dim hasPaymentWord = VelratoCanonicalTerms.ContainsAny(raw, "قبض", "دفع", "صرف")
-            Dim hasReceiptWord = VelratoCanonicalTerms.ContainsAny(raw, "ايصال", "إيصال", "اصال", "إصال", "سند")
-            Dim hasCreateVerb = VelratoCanonicalTerms.ContainsAny(raw, "انشئ", "أنشئ", "إنشاء", "انشاء", "انشا", "أنشأ", "انشي", "اعمل", "سجل", "ادخل", "إدخال")
+           Not VelratoCanonicalTerms.ContainsAny(raw, New String() {"حركة", "تقرير", "كشف", "اطبع", "طباعة", "طباعه"}) Then
+            Dim hasPaymentWord = VelratoCanonicalTerms.ContainsAny(raw, New String() {"قبض", "دفع", "صرف"})
+            Dim hasReceiptWord = VelratoCanonicalTerms.ContainsAny(raw, New String() {"ايصال", "إيصال", "اصال", "إصال", "سند"})
+            Dim hasCreateVerb = VelratoCanonicalTerms.ContainsAny(raw, New String() {"انشئ", "أنشئ", "إنشاء", "انشاء", "انشا", "أنشأ", "انشي", "اعمل", "سجل", "ادخل", "إدخال"})
             If hasPaymentWord AndAlso (hasReceiptWord OrElse hasCreateVerb) Then Return True
         End If
 
@@ -185,7 +185,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Dim raw = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
         If raw = "" Then Return False
 
-        Dim printOrView = VelratoCanonicalTerms.ContainsAny(raw,
+        Dim printOrView = VelratoCanonicalTerms.ContainsAny(raw,New String() {
                                                           U("0627 0646 0634 0626"),
                                                           U("0623 0646 0634 0626"),
                                                           U("0625 0646 0634 0627 0621"),
@@ -195,8 +195,8 @@ Partial Public NotInheritable Class SilaReceiptEntryService
                                                           U("0625 0646 0634 0627"),
                                                           U("0627 0639 0645 0644"),
                                                           U("0627 0639 0645") & " " & U("0644"),
-                                                          U("0639 0645 0644"))
-        Dim readOrPreview = VelratoCanonicalTerms.ContainsAny(raw,
+                                                          U("0639 0645 0644")})
+        Dim readOrPreview = VelratoCanonicalTerms.ContainsAny(raw,New String() {
                                                            U("0627 0634 0648 0641"),
                                                            U("0627 0642 0648 0627 0631"),
                                                            U("0627 0642 0648 0649 0645"),
@@ -206,13 +206,13 @@ Partial Public NotInheritable Class SilaReceiptEntryService
                                                            U("0637 0628 0627 0639 0647"),
                                                            U("0627 0631 0633 0644"),
                                                            U("0623 0631 0633 0644"),
-                                                           U("0627 0648 0631") & " " & U("0644"))
-        Dim bareReadVerb = VelratoCanonicalTerms.ContainsAny(raw,
+                                                           U("0627 0648 0631") & " " & U("0644")})
+        Dim bareReadVerb = VelratoCanonicalTerms.ContainsAny(raw,New String() {
                                                           U("0627 0642 0631"),
                                                           U("0627 0642 0631"),
                                                           U("0627 0642 0631"),
                                                           U("0627 0642 0631"),
-                                                          U("0627 0642 0631"))
+                                                          U("0627 0642 0631")})
         If printOrView AndAlso Not readOrPreview Then Return False
         If SilaBusinessRules.IsReceiptMovementReportRequestText(raw) Then Return True
         If SilaBusinessRules.IsReceiptDetailSingleRequestText(raw) OrElse SilaBusinessRules.IsReceiptDetailBatchRequestText(raw) Then

@@ -8,7 +8,7 @@ Imports System.Text.RegularExpressions
 
 Partial Public NotInheritable Class SilaReceiptEntryService
     ' ---------------- مساعدات ----------------
-    Private Shared Function ContainsAny(ByVal value As String, ByVal terms As IEnumerable(Of String)) As Boolean
+    Private Shared Function ContainsAny(ByVal value As String, ByVal ParamArray terms() As String) As Boolean
         ' Only the terms are normalized, so the caller must pass a value that is already
         ' normalized. Null terms are skipped, and a null value is treated as empty.
         Dim safe As String = If(value, "")

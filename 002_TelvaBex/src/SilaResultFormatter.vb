@@ -270,7 +270,7 @@ Public NotInheritable Class SilaResultFormatter
                 Case "out_of_stock_items"
                     Return A("2KfZhNij2LXZhtin2YEg2KfZhNmG2KfZgdiv2Kkg2YXZhiDYp9mE2YXYrtiy2YY=")
                 Case "item_profitability"
-                    If VelratoCanonicalTerms.ContainsAny(VelratoCanonicalTerms.NormalizeArabic(plan.UserText & "").ToLowerInvariant(), A("2LHYqNitINi12YbZgQ=="), A("2KPZsdio2KfYrSDYtdmG2YE=")) Then
+                    If VelratoCanonicalTerms.ContainsAny(VelratoCanonicalTerms.NormalizeArabic(plan.UserText & "").ToLowerInvariant(), New String() {A("2LHYqNitINi12YbZgQ=="), A("2KPZsdio2KfYrSDYtdmG2YE=")}) Then
                         Return A("2LHYqNit2YrYqSDYp9mE2KPYtdmG2KfZgSDYrdiz2Kgg2LXZhtmB")
                     End If
                     Return A("2LHYqNit2YrYqSDYp9mE2KPYtdmG2KfZgSDYrdiz2Kgg2YHYp9iq2YjYsdip")
@@ -469,7 +469,7 @@ Public NotInheritable Class SilaResultFormatter
 
     Private Shared Function ExtractAccountGroupScopeFromFilters(plan As SilaQueryPlan) As String
         If plan Is Nothing OrElse plan.Filters Is Nothing Then Return ""
-        For Each filter In plan.Filters
+        For Each filter As VelratoPlanFilter In plan.Filters
             If filter Is Nothing Then Continue For
             Select Case (filter.Field & "").Trim().ToLowerInvariant()
                 Case "account_group", "tree_name_3", "account_tree_level_3"
@@ -1164,7 +1164,7 @@ Public NotInheritable Class SilaResultFormatter
 
     Private Shared Function DescribePrimaryFilter(plan As SilaQueryPlan) As String
         If plan Is Nothing OrElse plan.Filters Is Nothing Then Return ""
-        For Each filter In plan.Filters
+        For Each filter As VelratoPlanFilter In plan.Filters
             If filter Is Nothing Then Continue For
             Select Case (filter.Field & "").Trim().ToLowerInvariant()
                 Case "item_name"
@@ -1203,7 +1203,7 @@ Public NotInheritable Class SilaResultFormatter
         If plan Is Nothing OrElse plan.Filters Is Nothing Then Return ""
 
         Dim parts As New List(Of String)()
-        For Each filter In plan.Filters
+        For Each filter As VelratoPlanFilter In plan.Filters
             If filter Is Nothing Then Continue For
             Select Case (filter.Field & "").Trim().ToLowerInvariant()
                 Case "item_name"
@@ -1235,7 +1235,7 @@ Public NotInheritable Class SilaResultFormatter
         Dim terms As New List(Of String)()
         If plan Is Nothing OrElse plan.Filters Is Nothing Then Return terms
 
-        For Each filter In plan.Filters
+        For Each filter As VelratoPlanFilter In plan.Filters
             If filter Is Nothing Then Continue For
             If String.Equals(filter.Field & "", "item_name", StringComparison.OrdinalIgnoreCase) Then
                 terms = SilaBusinessRules.ExpandItemNameSearchTerms(filter.Value)
