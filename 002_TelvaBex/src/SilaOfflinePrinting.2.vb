@@ -170,7 +170,7 @@ Public NotInheritable Class SilaOfflinePrinting
     Private Shared Function BookToAgent(book As SilaSnapBook, layouts As IEnumerable(Of SilaSnapLayout)) As JObject
         Dim reports = New JObject()
         ' The first non-empty layout per report name for this book's document type wins.
-        For Each layout In layouts
+        For Each layout As SilaSnapLayout In layouts
             ' Layouts are matched on the book's sheet id, truncated to an integer, and
             ' zero-length layouts are ignored.
             If layout.Base64.Length > 0 AndAlso layout.DocumentType = CInt(Fix(book.SheetId)) AndAlso

@@ -331,7 +331,7 @@ Public NotInheritable Class SilaOfflineUsers
             End If
 
             ' Verifiers of users who were excluded or are gone are deleted.
-            For Each userNo In SilaOfflineLogin.ListUserNumbers(store)
+            For Each userNo As Long In SilaOfflineLogin.ListUserNumbers(store)
                 If Not current.ContainsKey(userNo) AndAlso SilaOfflineLogin.RemoveUser(store, userNo) Then
                     result.Removed += 1
                     tr("removed:" & userNo.ToString(Globalization.CultureInfo.InvariantCulture))
@@ -345,7 +345,7 @@ Public NotInheritable Class SilaOfflineUsers
                 End If
             Next
             ' Entries for users who are no longer allowed are dropped from the state.
-            For Each userNo In state.Users.Keys.ToList()
+            For Each userNo As Long In state.Users.Keys.ToList()
                 If Not current.ContainsKey(userNo) Then state.Users.Remove(userNo)
             Next
             ' Saved before the long loops, so removals and the new allowed list persist even if
@@ -564,7 +564,7 @@ Public NotInheritable Class SilaOfflineUsers
         If Not state.Known Then Return result
         result.Known = True
         result.Total = state.Allowed.Count
-        For Each userNo In state.Allowed
+        For Each userNo As Long In state.Allowed
             Dim st As UserState = Nothing
             ' A snapshot from any earlier round still counts, as long as its format is 12 and the
             ' file exists.

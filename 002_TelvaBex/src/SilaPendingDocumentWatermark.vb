@@ -116,7 +116,7 @@ Public NotInheritable Class SilaPendingDocumentWatermark
             graphics.TranslateTransform(CSng(bounds.Left + bounds.Width / 2), CSng(bounds.Top + bounds.Height / 2))
             graphics.RotateTransform(-18)
 
-            Using wmFont As New Drawing.Font("Segoe UI", fontPx, FontStyle.Bold, GraphicsUnit.Pixel),
+            Using wmFont As New System.Drawing.Font("Segoe UI", fontPx, FontStyle.Bold, GraphicsUnit.Pixel),
                   brush As New SolidBrush(Color.FromArgb(46, tint.R, tint.G, tint.B)),
                   fmt As New StringFormat(StringFormatFlags.DirectionRightToLeft Or StringFormatFlags.NoWrap)
                 fmt.Alignment = StringAlignment.Center

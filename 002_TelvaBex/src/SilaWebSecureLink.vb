@@ -1017,7 +1017,7 @@ Friend NotInheritable Class SilaWebSecureLink
     ''' and UpkeepTunnel catch everything themselves.
     ''' </summary>
     Private Shared Function IsExpected(ex As Exception) As Boolean
-        Return TypeOf ex Is ArgumentException OrElse TypeOf ex Is InvalidOperationException OrElse TypeOf ex Is Net.Http.HttpRequestException OrElse TypeOf ex Is OperationCanceledException OrElse TypeOf ex Is WebException OrElse TypeOf ex Is IOException OrElse TypeOf ex Is UnauthorizedAccessException OrElse TypeOf ex Is Security.Cryptography.CryptographicException OrElse TypeOf ex Is ComponentModel.Win32Exception
+        Return TypeOf ex Is ArgumentException OrElse TypeOf ex Is InvalidOperationException OrElse TypeOf ex Is Net.Http.HttpRequestException OrElse TypeOf ex Is OperationCanceledException OrElse TypeOf ex Is WebException OrElse TypeOf ex Is IOException OrElse TypeOf ex Is UnauthorizedAccessException OrElse TypeOf ex Is System.Security.Cryptography.CryptographicException OrElse TypeOf ex Is ComponentModel.Win32Exception
     End Function
 
     Private Shared Function Friendly(ex As Exception, Optional automatic As Boolean = True) As String
@@ -1032,11 +1032,11 @@ Friend NotInheritable Class SilaWebSecureLink
             VelratoWebEvents.Add("تفصيل الاتصال بخادم سيلا: " & root.GetType().Name & " — " & root.Message)
             ' The TLS cause is guessed from the exception type or from SSL/TLS in the message
             ' text.
-            Dim cause = If(TypeOf root Is Security.Authentication.AuthenticationException OrElse root.Message.IndexOf("SSL", StringComparison.OrdinalIgnoreCase) >= 0 OrElse root.Message.IndexOf("TLS", StringComparison.OrdinalIgnoreCase) >= 0, "رفض ويندوز شهادة خادم سيلا على هذا الجهاز", If(TypeOf ex Is OperationCanceledException, "انتهت مهلة انتظار رد خادم سيلا", "تعذر الوصول إلى خادم سيلا من هذا الجهاز"))
+            Dim cause = If(TypeOf root Is System.Security.Authentication.AuthenticationException OrElse root.Message.IndexOf("SSL", StringComparison.OrdinalIgnoreCase) >= 0 OrElse root.Message.IndexOf("TLS", StringComparison.OrdinalIgnoreCase) >= 0, "رفض ويندوز شهادة خادم سيلا على هذا الجهاز", If(TypeOf ex Is OperationCanceledException, "انتهت مهلة انتظار رد خادم سيلا", "تعذر الوصول إلى خادم سيلا من هذا الجهاز"))
             Return cause & " (" & root.GetType().Name & ")؛ التفصيل في «آخر الأحداث»، و" & If(automatic, "يعيد سيلا المحاولة تلقائيًا كل ساعة.", "اضغط «تشغيل سيلا ويب» بعد قليل.")
         End If
         If TypeOf ex Is IOException OrElse TypeOf ex Is UnauthorizedAccessException Then Return "تعذر الكتابة في مجلد الشهادات (ProgramData\SilaWeb\tls). اضغط «خادم سيلا ويب» في «الجهاز الرئيسي | خدمات سيلا» ليعيد تثبيته."
-        If TypeOf ex Is Security.Cryptography.CryptographicException Then Return "تعذر إنشاء مفتاح الشهادة على هذا الجهاز."
+        If TypeOf ex Is System.Security.Cryptography.CryptographicException Then Return "تعذر إنشاء مفتاح الشهادة على هذا الجهاز."
         If TypeOf ex Is InvalidOperationException Then Return ex.Message
         Return "تعذر إكمال العملية (" & ex.GetType().Name & ")."
     End Function
