@@ -156,7 +156,7 @@ Public NotInheritable Class SilaOfflineSyncRunner
         token.ThrowIfCancellationRequested()
         status.Steps.Add(stepName)
         If options.Trace IsNot Nothing Then
-            options.Trace(stepName)
+            options.Trace.Invoke(stepName)
         End If
     End Sub
 

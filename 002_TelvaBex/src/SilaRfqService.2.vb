@@ -24,7 +24,7 @@ Public NotInheritable Class SilaRfqService
                                            "WHERE s.RfqDocType=@d AND s.RfqFatoraID=@f AND s.Del=0 ORDER BY s.ID",
                                            "@d", sheetId, "@f", fatoraId).Rows
             Dim quote As New SilaRfqSupplierQuote With {
-                .SupplierTreeID = ToLong(row("SupplierTreeID")),
+                .SupplierTreeID = SilaOrderWorkflowSql.ToLong(row("SupplierTreeID")),
                 .SupplierName = Convert.ToString(row("TreeName"), Globalization.CultureInfo.InvariantCulture).Trim(),
                 .PaymentTerms = Convert.ToString(row("PaymentTerms"), Globalization.CultureInfo.InvariantCulture),
                 .Note = Convert.ToString(row("Note"), Globalization.CultureInfo.InvariantCulture)
@@ -37,7 +37,7 @@ Public NotInheritable Class SilaRfqService
                 For Each price As DataRow In Query(connection, transaction,
                                                    "SELECT SourceLineID,Price FROM dbo.TblRfqQuoteLine WHERE QuoteID=@q AND Del=0 AND Price IS NOT NULL",
                                                    "@q", row("QuoteID")).Rows
-                    quote.Prices(ToLong(price("SourceLineID"))) = ToDec(price("Price"))
+                    quote.Prices(SilaOrderWorkflowSql.ToLong(price("SourceLineID"))) = ToDec(price("Price"))
                 Next
             End If
             quotes.Add(quote)
@@ -103,7 +103,7 @@ Public NotInheritable Class SilaRfqService
                             " WHERE a.ItemID=h.ItemID AND s.DocumentType IN (2,6,14) AND ISNULL(a.KmiaShra,0)>0 AND ISNULL(b.DocumentWait,0)<>1 AND ISNULL(b.Del,0)<>1 " &
                             "ORDER BY b.DocumentDate DESC,a.IDNumber DESC) lp " &
                             "WHERE h.DocumentType=@d AND h.FatoraID=@f AND h.IDNumber IN (" & idList & ")",
-                            "@d", sheetId, "@f", fatoraId).Rows.Cast(Of DataRow)().ToDictionary(Function(row) ToLong(row("IDNumber")))
+                            "@d", sheetId, "@f", fatoraId).Rows.Cast(Of DataRow)().ToDictionary(Function(row) SilaOrderWorkflowSql.ToLong(row("IDNumber")))
         For Each line In lines
             ' A line with no matching source row still gets a row, with an empty unit, a zero
             ' request price and DBNull costs.
@@ -141,7 +141,7 @@ Public NotInheritable Class SilaRfqService
             If sqlText = String.Empty Then Continue For
             ' Ids keep the order they are first seen and appear once, even when both sources name
             ' them.
-            For Each id As Long In Query(connection, transaction, sqlText).Rows.Cast(Of DataRow)().Select(Function(row) ToLong(row("TreeID"))).Where(Function(item) item > 0)
+            For Each id As Long In Query(connection, transaction, sqlText).Rows.Cast(Of DataRow)().Select(Function(row) SilaOrderWorkflowSql.ToLong(row("TreeID"))).Where(Function(item) item > 0)
                 If Not idsort.Contains(id) Then idsort.Add(id)
             Next
         Next
@@ -197,7 +197,7 @@ Public NotInheritable Class SilaRfqService
                            "@d", sheetId, "@f", fatoraId).Rows(0)
         Dim lines = Query(connection, transaction,
                           "SELECT IDNumber,ISNULL(ItemID,0) AS ItemID," & SilaOrderFulfilmentService.BaseQtySql("h") & " AS Qty FROM dbo.TblFatoraHaraka h WHERE h.DocumentType=@d AND h.FatoraID=@f",
-                          "@d", sheetId, "@f", fatoraId).Rows.Cast(Of DataRow)().ToDictionary(Function(row) ToLong(row("IDNumber")))
+                          "@d", sheetId, "@f", fatoraId).Rows.Cast(Of DataRow)().ToDictionary(Function(row) SilaOrderWorkflowSql.ToLong(row("IDNumber")))
         For Each quote In If(quotes, Enumerable.Empty(Of SilaRfqSupplierQuote)())
             ' Null entries and entries without a positive supplier id are skipped.
             If quote Is Nothing OrElse quote.SupplierTreeID <= 0 Then Continue For
@@ -208,7 +208,7 @@ Public NotInheritable Class SilaRfqService
             ' The quote takes the currency and rate of the request header. Negative lead days are
             ' stored as 0 and blank text as NULL. Terms are cut to 200 characters and the note to
             ' 400.
-            Dim quoteId As Long = ToLong(Scalar(connection, transaction,
+            Dim quoteId As Long = SilaOrderWorkflowSql.ToLong(Scalar(connection, transaction,
                                                 "DECLARE @ids TABLE(ID bigint); INSERT dbo.TblRfqQuote(RfqDocType,RfqFatoraID,SupplierTreeID,CurrID,CurrSarf,LeadDays,PaymentTerms,ValidUntil,Note,SaveUser,SaveDate,SaveTime,Del) OUTPUT INSERTED.QuoteID INTO @ids(ID) VALUES(@d,@f,@s,@c,@r,@lead,@terms,@valid,@note,@u,CONVERT(date,SYSDATETIME()),CONVERT(time(7),SYSDATETIME()),0); SELECT TOP(1) ID FROM @ids;",
                                                 "@d", sheetId, "@f", fatoraId, "@s", quote.SupplierTreeID, "@c", header("CurrID"), "@r", header("CurrSarf"),
                                                 "@lead", If(quote.LeadDays.HasValue, CType(Math.Max(0, quote.LeadDays.Value), Object), DBNull.Value),
@@ -297,7 +297,7 @@ Public NotInheritable Class SilaRfqService
         Dim quoteList = (If(quotes, Enumerable.Empty(Of SilaRfqSupplierQuote)())).Where(Function(item) item IsNot Nothing).ToList()
         If lines Is Nothing Then Return result
         For Each row As DataRow In lines.Rows
-            Dim lineId As Long = ToLong(row("LineID"))
+            Dim lineId As Long = SilaOrderWorkflowSql.ToLong(row("LineID"))
             ' The lowest price wins. A tie goes to the shorter lead time, with unknown lead time
             ' last, and then to the earlier quote in the list. Lines with no quoted price get no
             ' entry.

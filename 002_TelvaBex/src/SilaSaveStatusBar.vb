@@ -306,7 +306,7 @@ Public Partial Class SilaSaveStatusBar
         Dim stateWord = If(RecordState Is Nothing, If(_form Is Nothing, "", VelratoDocumentStateMark.CurrentDocumentWord(_form)), RecordState())
         StatusText.Text = _state.Describe(title, ReadText(RecordNumberControlName), stateWord, IsSettings)
         If _calmNote.Length > 0 AndAlso _calmNoteKey.Length > 0 AndAlso String.Equals(RecordKey(), _calmNoteKey, StringComparison.Ordinal) Then StatusText.Text &= "   |   " & _calmNote
-        If Not _state.IsDirty AndAlso ExternalUnsavedChanges IsNot Nothing AndAlso ExternalUnsavedChanges() Then StatusText.Text &= "   |   تعديلات غير محفوظة"
+        If Not _state.IsDirty AndAlso ExternalUnsavedChanges IsNot Nothing AndAlso ExternalUnsavedChanges.Invoke() Then StatusText.Text &= "   |   تعديلات غير محفوظة"
         If _hint <> "" Then
             ' Dropped once another record is selected. A hint set on a new record (key "") also
             ' shows on any other new record.
