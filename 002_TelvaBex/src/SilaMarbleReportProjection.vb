@@ -27,7 +27,7 @@ Public NotInheritable Class SilaMarbleReportProjection
         ' This check is also what lets the later ReadBoolean calls on IsService run without
         ' checking for the column.
         If Not source.Columns.Contains("IsService") Then Throw New ArgumentException("مصدر طباعة الرخام لا يحدد سطور المصنعيات.")
-        Dim includeItemAmounts = mode = SilaMarblePrintMode.Detailed OrElse mode = SilaMarblePrintMode.ServicesInvoice
+        Dim includeItemAmounts = mode = SilaMarblePrintMode.CustomerInvoice OrElse mode = SilaMarblePrintMode.ServicesInvoice
         Dim includeSketch = mode = SilaMarblePrintMode.SketchWorkOrder
         Dim target As New DataTable("MarbleLines")
         For Each columnName As String In {"Description", "MaterialName", "Dimensions", "Edges", "WorkerName", "UnitName", "QuantityUnit", "DisplayDescription", "EdgesWorker"}
@@ -81,7 +81,7 @@ Public NotInheritable Class SilaMarbleReportProjection
         For Each original In ordered
             ' Skipped rows never reach the groupStarts logic, so they neither open a group nor
             ' change the last printed item name.
-            If mode = SilaMarblePrintMode.Detailed AndAlso ReadFlag(original, "IsImplicit") Then Continue For
+            If mode = SilaMarblePrintMode.CustomerInvoice AndAlso ReadFlag(original, "IsImplicit") Then Continue For
             If mode = SilaMarblePrintMode.ServicesInvoice AndAlso Not ReadBoolean(original, "IsService") Then Continue For
             Dim group = ReadText(original, "GroupID")
             Dim isService = ReadFlag(original, "IsService")

@@ -87,7 +87,7 @@ Public NotInheritable Class SilaMarbleRuntime
     End Function
 
     Public Shared Function IsCommercialPrint(mode As SilaMarblePrintMode) As Boolean
-        Return mode = SilaMarblePrintMode.Commercial OrElse mode = SilaMarblePrintMode.ServicesInvoice
+        Return mode = SilaMarblePrintMode.CustomerInvoice OrElse mode = SilaMarblePrintMode.ServicesInvoice
     End Function
 End Class
 
