@@ -142,10 +142,10 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
                 ' This uses a separate short session with a 30 second timeout rather than _tgt,
                 ' and passes no cancellation token.
                 Using db As VelratoReferenceDb = VelratoReferenceCatalog.OpenEngineSession(_tgtCs, _opt.ApplicationName, Nothing, 30)
-                    db.NonQuery("UPDATE sila_ref.Catalog SET LastError = @e, LastRefreshStartedUtc = @s, TablesFailed = @f WHERE Id = 1", 0,
+                    db.NonQuery("UPDATE sila_ref.Catalog SET LastError = @e, LastRefreshStartedUtc = @s, TablesFailed = @f WHERE Id = 1", 0, New SqlClient.SqlParameter() {
                                  New SqlClient.SqlParameter("@e", SqlDbType.NVarChar, -1) With {.Value = message},
                                  New SqlClient.SqlParameter("@s", SqlDbType.DateTime2) With {.Value = _started},
-                                 New SqlClient.SqlParameter("@f", SqlDbType.Int) With {.Value = Res.Failures.Count})
+                                 New SqlClient.SqlParameter("@f", SqlDbType.Int) With {.Value = Res.Failures.Count}})
                 End Using
             Catch
 
@@ -459,11 +459,11 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
             ' the settings this plan was built with are recorded as those of
             ' this run
             _tgt.NonQuery("UPDATE sila_ref.Catalog SET PolicyHash = @p, AttachmentsEnabled = @a, " &
-                          "SourceServer = @s, SourceDatabase = @d WHERE Id = 1", 0,
+                          "SourceServer = @s, SourceDatabase = @d WHERE Id = 1", 0, New SqlClient.SqlParameter() {
                 New SqlClient.SqlParameter("@p", SqlDbType.NVarChar, 64) With {.Value = _policy.Hash},
                 New SqlClient.SqlParameter("@a", SqlDbType.Bit) With {.Value = _opt.AttachmentsEnabled},
                 New SqlClient.SqlParameter("@s", SqlDbType.NVarChar, 256) With {.Value = _sourceServer},
-                New SqlClient.SqlParameter("@d", SqlDbType.NVarChar, 256) With {.Value = _sourceDb})
+                New SqlClient.SqlParameter("@d", SqlDbType.NVarChar, 256) With {.Value = _sourceDb}})
             _info.PolicyHash = _policy.Hash
             _info.AttachmentsEnabled = _opt.AttachmentsEnabled
             _info.SourceDatabase = _sourceDb
@@ -686,9 +686,9 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
                     If Not stageOk Then
                         p.StagedFp = String.Empty : p.StagedStamp = Nothing
                         _tgt.NonQuery("UPDATE sila_ref.TableState SET StagedFp = NULL, StagedStampUtc = NULL " &
-                                      "WHERE SchemaName = @s AND TableName = @t", 0,
+                                      "WHERE SchemaName = @s AND TableName = @t", 0, New SqlClient.SqlParameter() {
                             New SqlClient.SqlParameter("@s", SqlDbType.NVarChar, 128) With {.Value = p.Schema},
-                            New SqlClient.SqlParameter("@t", SqlDbType.NVarChar, 128) With {.Value = p.Name})
+                            New SqlClient.SqlParameter("@t", SqlDbType.NVarChar, 128) With {.Value = p.Name}})
                     End If
                 End If
                 ' a live table that no longer matches its recorded fingerprint
@@ -717,10 +717,10 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
             Dim f As New VelratoReferenceTableFailure() With {.Table = p.Key, .Reason = VelratoReferenceSql.FirstLine(message)}
             Res.Failures.Add(f)
             Try
-                _tgt.NonQuery("UPDATE sila_ref.TableState SET LastError = @e WHERE SchemaName = @s AND TableName = @t", 0,
+                _tgt.NonQuery("UPDATE sila_ref.TableState SET LastError = @e WHERE SchemaName = @s AND TableName = @t", 0, New SqlClient.SqlParameter() {
                    New SqlClient.SqlParameter("@e", SqlDbType.NVarChar, -1) With {.Value = f.Reason},
                    New SqlClient.SqlParameter("@s", SqlDbType.NVarChar, 128) With {.Value = p.Schema},
-                   New SqlClient.SqlParameter("@t", SqlDbType.NVarChar, 128) With {.Value = p.Name})
+                   New SqlClient.SqlParameter("@t", SqlDbType.NVarChar, 128) With {.Value = p.Name}})
             Catch
             End Try
         End Sub

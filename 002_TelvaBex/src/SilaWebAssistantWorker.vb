@@ -122,7 +122,7 @@ Public NotInheritable Class SilaWebAssistantWorker
     Friend Shared Function ComputeState() As String
         Try
             ' Any failure in the route or licence check counts as unlicensed.
-            If Not VelratoWebSeats.RouteAllowsWeb() OrElse Not VelratoModuleAccessService.HasSilaAiLicence() Then Return "unlicensed"
+            If Not VelratoWebSeats.RouteAllowsWeb() OrElse Not VelratoModuleAccessService.HasVelratoAiLicence() Then Return "unlicensed"
         Catch
             Return "unlicensed"
         End Try
