@@ -29,7 +29,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
     Private Shared Function ReadAccountsCurrencies(ByVal request As SilaScopedAccountBalanceRequest, ByVal ids() As Long, ByVal chartParents As Dictionary(Of Long, Long),
                                                    ByVal token As CancellationToken) As SilaScopedAccountCurrencyBatchResult
         Dim result As New Dictionary(Of Long, IReadOnlyList(Of SilaScopedAccountCurrencyLine))
-        If request Is Nothing OrElse request.CaptureState <> SilaPermissionCaptureState.Loaded OrElse Not request.CurrencyAccess OrElse ids.Length = 0 Then
+        If request Is Nothing OrElse request.CaptureState <> SilaScopedAccountBalanceState.Complete OrElse Not request.CurrencyAccess OrElse ids.Length = 0 Then
             Return New SilaScopedAccountCurrencyBatchResult(request, result)
         End If
 
