@@ -63,9 +63,9 @@ Partial Public Class FrmChoseCombany
         ' In cloud mode nothing is saved locally. A company is promoted only when the runtime is
         ' ready and at least one company has features; otherwise the buttons are refreshed
         ' instead.
-        If VelratoCloudRuntime.IsOnline Then
-            If VelratoCloudRuntime.IsReady Then
-                If VelratoCloudRuntime.Profile.Companies.Any(Function(c) c.Features IsNot Nothing) Then
+        If SilaCloudRuntime.IsOnline Then
+            If SilaCloudRuntime.IsReady Then
+                If SilaCloudRuntime.Profile.Companies.Any(Function(c) c.Features IsNot Nothing) Then
                     PromoteCloudCompany()
                     Return
                 End If
@@ -93,7 +93,7 @@ Partial Public Class FrmChoseCombany
 
     Private Sub UpdateResidentDefaultAvailability(online As Boolean)
         ' Cloud layout is used only when the runtime also supports online mode.
-        online = online AndAlso VelratoCloudRuntime.SupportsOnline
+        online = online AndAlso SilaCloudRuntime.SupportsOnline
         ApplySelectorStatusColor(String.Empty)
 
         BtnCloudClients.Visible = online
@@ -123,7 +123,7 @@ Partial Public Class FrmChoseCombany
         If SelectionSummary Is Nothing OrElse _selectorClosing Then Return
         Dim rowSelected As Boolean = GridView1.IsDataRow(GridView1.FocusedRowHandle)
         UpdateSelectorHeading()
-        If VelratoCloudRuntime.IsOnline Then
+        If SilaCloudRuntime.IsOnline Then
             UpdateCloudTrialActions()
         Else
             BtnResidentDefault.Enabled = rowSelected AndAlso GridControl1.Enabled

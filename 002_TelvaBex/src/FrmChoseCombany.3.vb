@@ -312,13 +312,13 @@ Partial Public Class FrmChoseCombany
             Dim connectionState As New StartupConnectionState
 
             ' السحابة هي النظام المصدر عندما تتوفر الإتاحة.
-            If VelratoCloudRuntime.IsOnline Then
+            If SilaCloudRuntime.IsOnline Then
                 InitializeCloudSelector()
                 Return
             End If
 
             connectionState.Defaults = SilaStartupConnectionDefaults.Resolve(My.Settings.server_name, My.Settings.name_sa, My.Settings.pas_sa, My.Settings.Company_db, Environment.MachineName)
-            VelratoCloudRuntime.ValidateServerAccess(connectionState.Defaults.ServerName, connectionState.Defaults.CompanyDatabase)
+            SilaCloudRuntime.ValidateServerAccess(connectionState.Defaults.ServerName, connectionState.Defaults.CompanyDatabase)
 
             ' Settings are written back only when defaults had to be filled in.
             If connectionState.Defaults.UsesDefaultValues Then
@@ -445,9 +445,9 @@ Partial Public Class FrmChoseCombany
 
         ' Online, the list comes from the cloud. Offline, it is read from the local COMPANY table,
         ' and the failure classifier decides which branch below runs.
-        UpdateResidentDefaultAvailability(VelratoCloudRuntime.IsOnline)
+        UpdateResidentDefaultAvailability(SilaCloudRuntime.IsOnline)
 
-        If VelratoCloudRuntime.IsOnline Then
+        If SilaCloudRuntime.IsOnline Then
             RefreshCloudCompanies(False)
             Return
         End If

@@ -8,7 +8,7 @@ Partial Public Class FrmChoseCombany
 #Region "...الدخول Sub..."
 
     Private Async Sub LogginTimer_Tick(sender As Object, e As EventArgs) Handles LogginTimer.Tick
-        If VelratoCloudRuntime.IsOnline Then
+        If SilaCloudRuntime.IsOnline Then
             CancelResidentAutomaticSelection()
             LogginTimer.Stop()
             Return
@@ -73,8 +73,8 @@ Partial Public Class FrmChoseCombany
 
     Private Async Sub RefreshCloudCompanies(Optional openPreparedCompany As Boolean = False)
         ' This blocks overlapping refreshes and any refresh while a company is opening.
-        If _cloudLoading OrElse _cloudOpening OrElse Not VelratoCloudRuntime.IsOnline Then Return
-        If Not VelratoCloudRuntime.IsBound Then
+        If _cloudLoading OrElse _cloudOpening OrElse Not SilaCloudRuntime.IsOnline Then Return
+        If Not SilaCloudRuntime.IsBound Then
             ShowTrialWelcome()
             Return
         End If
@@ -87,26 +87,26 @@ Partial Public Class FrmChoseCombany
         _cloudLoadCancellation = New CancellationTokenSource()
         GridControl1.Enabled = False
         Try
-            Await VelratoCloudRuntime.RefreshAsync(_cloudLoadCancellation.Token)
+            Await SilaCloudRuntime.RefreshAsync(_cloudLoadCancellation.Token)
             ' The form may have closed or gone offline during the await, so controls are touched
             ' only while it is still usable.
-            If IsDisposed OrElse _selectorClosing OrElse Not VelratoCloudRuntime.IsOnline Then Return
-            GridControl1.DataSource = VelratoCloudRuntime.CompanyTable()
-            Dim rowHandle As Integer = GridView1.LocateByValue("databasename", VelratoCloudRuntime.LastClientDatabase)
+            If IsDisposed OrElse _selectorClosing OrElse Not SilaCloudRuntime.IsOnline Then Return
+            GridControl1.DataSource = SilaCloudRuntime.CompanyTable()
+            Dim rowHandle As Integer = GridView1.LocateByValue("databasename", SilaCloudRuntime.LastClientDatabase)
             If rowHandle >= 0 Then
                 GridView1.FocusedRowHandle = rowHandle
             End If
-            If VelratoCloudRuntime.Profile.Companies.Count = 0 AndAlso VelratoCloudRuntime.PendingTrial Then
+            If SilaCloudRuntime.Profile.Companies.Count = 0 AndAlso SilaCloudRuntime.PendingTrial Then
                 BeginInvoke(New MethodInvoker(AddressOf ShowTrialWelcome))
             End If
             ApplySelectorProductCaption()
-            TelvaBexModule.Company_db = VelratoCloudRuntime.Profile.RegistryDatabase
+            TelvaBexModule.Company_db = SilaCloudRuntime.Profile.RegistryDatabase
             ApplyCompanySelectionProduct(CStr(TelvaBexModule.Company_db))
             UpdateCloudTrialActions()
             loaded = True
         Catch ex As OperationCanceledException
         Catch ex As Exception
-            If Not IsDisposed AndAlso Not _selectorClosing AndAlso VelratoCloudRuntime.IsOnline Then
+            If Not IsDisposed AndAlso Not _selectorClosing AndAlso SilaCloudRuntime.IsOnline Then
                 ' A denial gets no fallback list. It shows an empty table and the error details
                 ' instead.
                 Dim fallbackTable As DataTable = If(SilaBranchFallback.IsDenial(ex), Nothing,
@@ -124,8 +124,8 @@ Partial Public Class FrmChoseCombany
             _cloudLoading = False
             If Not IsDisposed AndAlso Not _selectorClosing Then
                 GridControl1.Enabled = True
-                BtnEditDB.Enabled = VelratoCloudRuntime.IsBound
-                BtnDeleteDB.Enabled = VelratoCloudRuntime.IsBound
+                BtnEditDB.Enabled = SilaCloudRuntime.IsBound
+                BtnDeleteDB.Enabled = SilaCloudRuntime.IsBound
             End If
         End Try
         ' This runs after Finally has re-enabled the grid. It opens only after a successful load

@@ -74,7 +74,7 @@ Partial Public Class FrmChoseCombany
     Dim objMutex As Threading.Mutex
     Private _companySelectionSupportLauncher As Func(Of IWin32Window, ZaldaTorEntryPoint, String, String, Boolean) =
         Function(owner, entryPoint, companyKey, companyName) ZaldaTorRuntime.Open(owner, entryPoint, companyKey, companyName, Nothing)
-    Private _companySelectionLicenseLoader As Func(Of Boolean) = Function() VelratoActivationRuntime.LoadLocalLicense(True)
+    Private _companySelectionLicenseLoader As Func(Of Boolean) = Function() SilaActivationRuntime.LoadLocalLicense(True)
     Private _companySelectionSupportOpening As Boolean
     Private _selectorClosing As Boolean
     Private _refreshingCompanies As Boolean
@@ -90,10 +90,10 @@ Partial Public Class FrmChoseCombany
         UpdateResidentDefaultAvailability(True)
         LogginTimer.Stop()
         ApplySelectorProductCaption()
-        BtnEditDB.Enabled = VelratoCloudRuntime.IsBound
-        BtnDeleteDB.Enabled = VelratoCloudRuntime.IsBound
+        BtnEditDB.Enabled = SilaCloudRuntime.IsBound
+        BtnDeleteDB.Enabled = SilaCloudRuntime.IsBound
 
-        If Not VelratoCloudRuntime.IsBound Then
+        If Not SilaCloudRuntime.IsBound Then
 
             ' Queued so the trial flow opens only after initialisation has returned, with this
             ' form as owner.
@@ -112,14 +112,14 @@ Partial Public Class FrmChoseCombany
     ''' </summary>
     Private Sub ShowTrialWelcome()
 
-        If VelratoCloudRuntime.SavedClients().Count > 0 AndAlso Not VelratoCloudRuntime.IsBound Then
+        If SilaCloudRuntime.SavedClients().Count > 0 AndAlso Not SilaCloudRuntime.IsBound Then
 
             ShowCloudClients()
             Return
 
         End If
 
-        If VelratoCloudRuntime.PendingAdministration() IsNot Nothing Then
+        If SilaCloudRuntime.PendingAdministration() IsNot Nothing Then
 
             OpenCloudAdministration()
             Return
@@ -145,10 +145,10 @@ Partial Public Class FrmChoseCombany
     Private Sub ResetCloudSelectorAfterCancel()
 
         GridControl1.Enabled = True
-        BtnEditDB.Enabled = VelratoCloudRuntime.IsBound
-        BtnDeleteDB.Enabled = VelratoCloudRuntime.IsBound
+        BtnEditDB.Enabled = SilaCloudRuntime.IsBound
+        BtnDeleteDB.Enabled = SilaCloudRuntime.IsBound
 
-        If Not VelratoCloudRuntime.IsBound Then
+        If Not SilaCloudRuntime.IsBound Then
 
             GridControl1.DataSource = CreateEmptyCompanyTable()
             ApplySelectorProductCaption()
@@ -171,7 +171,7 @@ Partial Public Class FrmChoseCombany
         BtnResidentDefault.Text = "تفعيل النسخة"
         ApplySelectorStatusColor(String.Empty)
 
-        If Not VelratoCloudRuntime.IsReady Then
+        If Not SilaCloudRuntime.IsReady Then
 
             Return
 
@@ -182,14 +182,14 @@ Partial Public Class FrmChoseCombany
 
         ' With no focused company, or no feature data outside scoped device access, the status
         ' keeps the generic prompt and the button stays disabled.
-        If focusedCompany Is Nothing OrElse (focusedCompany.Features Is Nothing AndAlso Not VelratoCloudRuntime.UsesScopedDeviceAccess) Then
+        If focusedCompany Is Nothing OrElse (focusedCompany.Features Is Nothing AndAlso Not SilaCloudRuntime.UsesScopedDeviceAccess) Then
 
             Return
 
         End If
 
         BtnNewDB.Enabled = True
-        ResidentStartupStatus.Text = VelratoCloudRuntime.TrialCaption(focusedCompany)
+        ResidentStartupStatus.Text = SilaCloudRuntime.TrialCaption(focusedCompany)
         ApplySelectorStatusColor(focusedCompany.Lifecycle)
         BtnResidentDefault.Text = If(focusedCompany.Lifecycle = "TrialActive", "تفعيل النسخة", "بيانات التفعيل")
         ' Activation is offered only for trial or paid companies, and only while the grid is
@@ -200,7 +200,7 @@ Partial Public Class FrmChoseCombany
 
     Private Sub PromoteCloudCompany()
 
-        If Not VelratoCloudRuntime.IsReady Then
+        If Not SilaCloudRuntime.IsReady Then
 
             Return
 
@@ -232,20 +232,20 @@ Partial Public Class FrmChoseCombany
     ''' </summary>
     Private Function FocusedCloudCompany() As SilaCloudCompany
 
-        If Not VelratoCloudRuntime.IsReady Then
+        If Not SilaCloudRuntime.IsReady Then
 
             Return Nothing
 
         End If
 
         Dim databaseName As String = Convert.ToString(GridView1.GetFocusedRowCellValue("databasename"))
-        Return VelratoCloudRuntime.Profile.Companies.FirstOrDefault(Function(company) company.Database = databaseName)
+        Return SilaCloudRuntime.Profile.Companies.FirstOrDefault(Function(company) company.Database = databaseName)
 
     End Function
 
     Private Sub CloudCompanyFocusChanged(sender As Object, e As DevExpress.XtraGrid.Views.Base.FocusedRowChangedEventArgs) Handles GridView1.FocusedRowChanged
 
-        If VelratoCloudRuntime.IsOnline Then
+        If SilaCloudRuntime.IsOnline Then
 
             UpdateCloudTrialActions()
 
@@ -258,7 +258,7 @@ Partial Public Class FrmChoseCombany
         ShowSelectorLogo()
 
         ' Ignored while a cloud load or open is in progress, and while offline.
-        If _cloudLoading OrElse _cloudOpening OrElse Not VelratoCloudRuntime.IsOnline Then
+        If _cloudLoading OrElse _cloudOpening OrElse Not SilaCloudRuntime.IsOnline Then
 
             Return
 
@@ -282,10 +282,10 @@ Partial Public Class FrmChoseCombany
             ApplySelectorProductCaption()
             ResidentStartupStatus.Text = "اختر عميلًا لعرض شركاته"
             BtnResidentDefault.Enabled = False
-            BtnEditDB.Enabled = VelratoCloudRuntime.IsBound
-            BtnDeleteDB.Enabled = VelratoCloudRuntime.IsBound
+            BtnEditDB.Enabled = SilaCloudRuntime.IsBound
+            BtnDeleteDB.Enabled = SilaCloudRuntime.IsBound
 
-            If VelratoCloudRuntime.IsBound Then
+            If SilaCloudRuntime.IsBound Then
 
                 RefreshCloudCompanies(False)
 
@@ -297,7 +297,7 @@ Partial Public Class FrmChoseCombany
 
     Public Sub ResumeCloudCompanySelection()
 
-        If VelratoCloudRuntime.IsOnline Then
+        If SilaCloudRuntime.IsOnline Then
 
             RefreshCloudCompanies(False)
 
@@ -329,10 +329,10 @@ Partial Public Class FrmChoseCombany
         ' If nothing is focused, administration opens without a primary client.
         Dim primaryClientId As Guid? = Nothing
 
-        If VelratoCloudRuntime.IsReady Then
+        If SilaCloudRuntime.IsReady Then
 
             Dim databaseName As String = Convert.ToString(GridView1.GetFocusedRowCellValue("databasename"))
-            Dim focusedCompany As SilaCloudCompany = VelratoCloudRuntime.Profile.Companies.
+            Dim focusedCompany As SilaCloudCompany = SilaCloudRuntime.Profile.Companies.
                 FirstOrDefault(Function(company) company.Database = databaseName)
 
             If focusedCompany IsNot Nothing Then
@@ -355,7 +355,7 @@ Partial Public Class FrmChoseCombany
             ' trial welcome flow.
             GridControl1.DataSource = CreateEmptyCompanyTable()
 
-            If VelratoCloudRuntime.IsBound Then
+            If SilaCloudRuntime.IsBound Then
 
                 RefreshCloudCompanies(False)
 
@@ -388,7 +388,7 @@ Partial Public Class FrmChoseCombany
 
         ' Markers apply only to local companies. While online, the default key and the running set
         ' stay empty, so no row is marked.
-        If VelratoCloudRuntime.IsOnline Then
+        If SilaCloudRuntime.IsOnline Then
 
             Return
 

@@ -28,9 +28,9 @@ Public Class FrmCloudAccounts
         snapshot.Columns.Add("CustomerName")
         snapshot.Columns.Add("State")
 
-        For Each client As SilaCloudSavedAccount In VelratoCloudRuntime.SavedClients()
+        For Each client As SilaCloudSavedAccount In SilaCloudRuntime.SavedClients()
             snapshot.Rows.Add(client.AccountId, client.CustomerName,
-                              If(client.AccountId = VelratoCloudRuntime.ActiveClientId, "الحالي", "مرتبط"))
+                              If(client.AccountId = SilaCloudRuntime.ActiveClientId, "الحالي", "مرتبط"))
         Next
 
         clientsGrid.DataSource = snapshot
@@ -80,7 +80,7 @@ Public Class FrmCloudAccounts
                            "تبقى شركاته وبياناته على السيرفر. ستحتاج رمز ربط جديدًا لإضافته مجددًا.",
                            "إزالة ربط العميل", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
             Try
-                VelratoCloudRuntime.ForgetClient(Convert.ToString(clientsView.GetFocusedRowCellValue("AccountId")))
+                SilaCloudRuntime.ForgetClient(Convert.ToString(clientsView.GetFocusedRowCellValue("AccountId")))
                 BindingChanged = True
                 LoadClients()
             Catch ex As Exception
@@ -100,7 +100,7 @@ Public Class FrmCloudAccounts
 
         SetBusy(True)
         Try
-            Await VelratoCloudRuntime.SwitchClientAsync(Convert.ToString(clientsView.GetFocusedRowCellValue("AccountId")), _cancellation.Token)
+            Await SilaCloudRuntime.SwitchClientAsync(Convert.ToString(clientsView.GetFocusedRowCellValue("AccountId")), _cancellation.Token)
             BindingChanged = True
             ' Setting DialogResult closes the form only on success. On failure it stays open with
             ' the error in statusLabel.
@@ -122,9 +122,9 @@ Public Class FrmCloudAccounts
         Try
             ' The Using block disposes the interaction on every exit, including the early Return
             ' after a trial release.
-            Using interaction = VelratoCloudRuntime.BeginActivationInteraction(Me)
+            Using interaction = SilaCloudRuntime.BeginActivationInteraction(Me)
                 If IsSupportCode(codeEditor.Text) Then
-                    If Await VelratoCloudRuntime.ReleaseTrialClaimAsync(codeEditor.Text, _cancellation.Token) Then
+                    If Await SilaCloudRuntime.ReleaseTrialClaimAsync(codeEditor.Text, _cancellation.Token) Then
                         codeEditor.Text = ""
                         TrialReleased = True
                         DialogResult = DialogResult.OK
@@ -134,7 +134,7 @@ Public Class FrmCloudAccounts
                     Return
                 End If
 
-                Await VelratoCloudRuntime.AddClientAsync(codeEditor.Text, _cancellation.Token)
+                Await SilaCloudRuntime.AddClientAsync(codeEditor.Text, _cancellation.Token)
                 codeEditor.Text = ""
                 BindingChanged = True
                 DialogResult = DialogResult.OK

@@ -36,10 +36,10 @@ Partial Public Class FrmCloudAdministration
         daysEditor.Enabled = Not _busy AndAlso _snapshot IsNot Nothing AndAlso _snapshot.AccessKind = "Trial"
         ' While an operation is pending, new commands stay disabled, so only the continue button
         ' can act on the server.
-        commandsLayout.Enabled = Not _busy AndAlso _snapshot IsNot Nothing AndAlso VelratoCloudRuntime.PendingAdministration() Is Nothing
+        commandsLayout.Enabled = Not _busy AndAlso _snapshot IsNot Nothing AndAlso SilaCloudRuntime.PendingAdministration() Is Nothing
         continueButton.Enabled = Not _busy
-        continueButton.Text = If(VelratoCloudRuntime.PendingAdministration() Is Nothing, "تحديث البيانات", "متابعة العملية")
-        unlinkButton.Enabled = Not _busy AndAlso VelratoCloudRuntime.IsBound AndAlso SilaCloudPolicy.IsConnectionAdministrator(_password)
+        continueButton.Text = If(SilaCloudRuntime.PendingAdministration() Is Nothing, "تحديث البيانات", "متابعة العملية")
+        unlinkButton.Enabled = Not _busy AndAlso SilaCloudRuntime.IsBound AndAlso SilaCloudPolicy.IsConnectionAdministrator(_password)
     End Sub
 
     Private Sub UnlinkClicked(sender As Object, e As EventArgs) Handles unlinkButton.Click
@@ -79,7 +79,7 @@ Partial Public Class FrmCloudAdministration
         _busy = True
         SetBusy()
         Try
-            If VelratoCloudRuntime.PendingAdministration() IsNot Nothing Then
+            If SilaCloudRuntime.PendingAdministration() IsNot Nothing Then
                 Await ContinuePending()
             Else
                 Await ReloadSnapshot()
@@ -93,12 +93,12 @@ Partial Public Class FrmCloudAdministration
     End Sub
 
     Private Async Function ContinuePending() As Task
-        Dim pending = VelratoCloudRuntime.PendingAdministration()
+        Dim pending = SilaCloudRuntime.PendingAdministration()
         If pending Is Nothing Then Return
         Dim status As SilaCloudAdministrationInfo = Nothing
         Dim notFound = False
         Try
-            status = Await VelratoCloudRuntime.AdministrationStatusAsync(pending.RequestId, _cancel.Token)
+            status = Await SilaCloudRuntime.AdministrationStatusAsync(pending.RequestId, _cancel.Token)
         Catch ex As SilaCloudRequestException When ex.StatusCode = 404
             notFound = True
         End Try
@@ -111,7 +111,7 @@ Partial Public Class FrmCloudAdministration
                 pending.InitialPassword = FrmCloudTrial.AskInitialPassword(Me, pending.CustomerName)
                 If pending.InitialPassword Is Nothing Then Return
             End If
-            status = Await VelratoCloudRuntime.SubmitAdministrationAsync(pending, _password, _cancel.Token)
+            status = Await SilaCloudRuntime.SubmitAdministrationAsync(pending, _password, _cancel.Token)
         End If
         ' This polls at most 90 times, about 2000 ms apart, or roughly three minutes. It then
         ' returns with the operation still pending, and the continue button resumes it.
@@ -119,7 +119,7 @@ Partial Public Class FrmCloudAdministration
             If status.State = "Completed" Then
                 ' The completion is recorded before the disposal check, so it is kept even if the
                 ' form has closed.
-                VelratoCloudRuntime.CompleteAdministration(status)
+                SilaCloudRuntime.CompleteAdministration(status)
                 If IsDisposed Then Return
                 ' A Create with an initial password reports the login name. A Reset or a Create
                 ' without one points to the default admin login.
@@ -132,7 +132,7 @@ Partial Public Class FrmCloudAdministration
             ' Closing the form cancels this token, which ends the wait with a cancellation
             ' exception that the calling handler catches.
             Await Task.Delay(2000, _cancel.Token)
-            status = Await VelratoCloudRuntime.AdministrationStatusAsync(pending.RequestId, _cancel.Token)
+            status = Await SilaCloudRuntime.AdministrationStatusAsync(pending.RequestId, _cancel.Token)
         Next
     End Function
 
@@ -190,7 +190,7 @@ Partial Public Class FrmCloudAdministration
                 request.InitialPassword = FrmCloudTrial.AskInitialPassword(Me, request.CustomerName)
                 If request.InitialPassword Is Nothing Then Return
             End If
-            Await VelratoCloudRuntime.SubmitAdministrationAsync(request, _password, _cancel.Token)
+            Await SilaCloudRuntime.SubmitAdministrationAsync(request, _password, _cancel.Token)
             ' ContinuePending follows whatever PendingAdministration returns, and returns at once
             ' if that is Nothing.
             Await ContinuePending()
@@ -217,7 +217,7 @@ Partial Public Class FrmCloudAdministration
         _busy = True
         SetBusy()
         Try
-            If VelratoCloudRuntime.PendingAdministration() IsNot Nothing Then
+            If SilaCloudRuntime.PendingAdministration() IsNot Nothing Then
                 Await ContinuePending()
             Else
                 Await ReloadSnapshot()
@@ -231,7 +231,7 @@ Partial Public Class FrmCloudAdministration
     End Sub
 
     Private Async Function ReloadSnapshot() As Task
-        Dim snapshot = Await VelratoCloudRuntime.AdministrationSnapshotAsync(_password, _cancel.Token)
+        Dim snapshot = Await SilaCloudRuntime.AdministrationSnapshotAsync(_password, _cancel.Token)
         If IsDisposed Then Return
         _snapshot = snapshot
         customerEditor.Text = snapshot.CustomerName

@@ -68,7 +68,7 @@ Public Class FrmCloudTrial
                 ' shown below the field.
                 AddHandler confirm.Click, Sub()
                                               Try
-                                                  VelratoCloudRuntime.ValidateInitialPassword(password.Text)
+                                                  SilaCloudRuntime.ValidateInitialPassword(password.Text)
                                                   form.DialogResult = DialogResult.OK
                                               Catch ex As ArgumentException
                                                   validation.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmCloudTrial.ValidatePassword", ex.Message)
@@ -109,8 +109,8 @@ Public Class FrmCloudTrial
         loaded = True
         ' A draft left from an earlier run is reloaded, and its name, number and activity are
         ' locked so the resumed request matches them.
-        If VelratoCloudRuntime.PendingTrial Then
-            Dim trial = VelratoCloudRuntime.TrialDetails()
+        If SilaCloudRuntime.PendingTrial Then
+            Dim trial = SilaCloudRuntime.TrialDetails()
             person.Text = trial(0)
             contact.Text = trial(1)
             activity.Text = trial(2)
@@ -129,7 +129,7 @@ Public Class FrmCloudTrial
                                    phoneGeneration += 1
                                    cancellation.Cancel()
                                    companyPassword.Text = String.Empty
-                                   If DialogResult <> DialogResult.OK Then VelratoCloudRuntime.DiscardTrialDraft()
+                                   If DialogResult <> DialogResult.OK Then SilaCloudRuntime.DiscardTrialDraft()
                                End Sub
     End Sub
 
@@ -155,11 +155,11 @@ Public Class FrmCloudTrial
 
     Private Sub TrialShown(sender As Object, e As EventArgs)
         ' Offline: the form closes at once with a non-OK result.
-        If Not VelratoCloudRuntime.IsOnline Then
+        If Not SilaCloudRuntime.IsOnline Then
             Close()
             Return
         End If
-        If VelratoCloudRuntime.PendingTrial Then
+        If SilaCloudRuntime.PendingTrial Then
             wizard.SelectedPage = ProvisionPage
             ' The progress bar stays idle until the user chooses to continue.
             progress.Properties.Stopped = True
@@ -219,10 +219,10 @@ Public Class FrmCloudTrial
         ' characters.
         If String.IsNullOrWhiteSpace(person.Text) OrElse person.Text.Trim().Length > 200 OrElse
                 person.Text.Any(AddressOf Char.IsControl) Then Throw New ArgumentException("أدخل اسم المستخدم.")
-        VelratoCloudRuntime.ValidateInitialPassword(companyPassword.Text)
+        SilaCloudRuntime.ValidateInitialPassword(companyPassword.Text)
         ' Called only so an invalid number stops the step; the normalized value is produced again
         ' when sending.
-        VelratoCloudRuntime.NormalizeTrialPhonePreview(contact.Text, Convert.ToString(country.EditValue))
+        SilaCloudRuntime.NormalizeTrialPhonePreview(contact.Text, Convert.ToString(country.EditValue))
     End Sub
 
     Private Function SelectedSetup() As VelratoCloudCompanySetup
@@ -276,7 +276,7 @@ Public Class FrmCloudTrial
 
     Private Sub PromptManualSend()
         Try
-            destination.Text = "رقم الواتساب: " & ChrW(&H2066) & VelratoCloudRuntime.NormalizeTrialPhonePreview(contact.Text, Convert.ToString(country.EditValue)) & ChrW(&H2069)
+            destination.Text = "رقم الواتساب: " & ChrW(&H2066) & SilaCloudRuntime.NormalizeTrialPhonePreview(contact.Text, Convert.ToString(country.EditValue)) & ChrW(&H2069)
         Catch ex As ArgumentException
         End Try
         ' Zero wait, so the send button is enabled at once.
@@ -347,18 +347,18 @@ Public Class FrmCloudTrial
     ''' Overridable, so a derived form can replace the network calls.
     ''' </summary>
     Protected Overridable Function SendPhoneRequestAsync(number As String, attemptId As Guid) As Task(Of VelratoCloudTrialPhoneChallenge)
-        Return VelratoCloudRuntime.RequestTrialPhoneAsync(context, number, Convert.ToString(country.EditValue), cancellation.Token,
+        Return SilaCloudRuntime.RequestTrialPhoneAsync(context, number, Convert.ToString(country.EditValue), cancellation.Token,
             activity.Text.Trim(), attemptId)
     End Function
 
     Protected Overridable Function VerifyPhoneRequestAsync(challengeId As Guid, digits As String) As Task(Of SilaCloudTrialPhoneProof)
-        Return VelratoCloudRuntime.VerifyTrialPhoneAsync(context, challengeId, digits, cancellation.Token)
+        Return SilaCloudRuntime.VerifyTrialPhoneAsync(context, challengeId, digits, cancellation.Token)
     End Function
 
     Protected Overridable Function StartTrialRequestAsync(setup As VelratoCloudCompanySetup) As Task
         ' Sends the verified number when a verification exists, otherwise the raw entry; an empty
         ' password is passed as Nothing.
-        Return VelratoCloudRuntime.BeginTrialAsync(person.Text,
+        Return SilaCloudRuntime.BeginTrialAsync(person.Text,
             If(verification Is Nothing, contact.Text, verification.Result.Phone), activity.Text,
             cancellation.Token, verification, If(companyPassword.Text.Length = 0, Nothing, companyPassword.Text), setup)
     End Function
@@ -410,13 +410,13 @@ Public Class FrmCloudTrial
         ' companies are listed.
         Me.context = Nothing
         InvalidatePhone(Me, EventArgs.Empty)
-        Await VelratoCloudRuntime.RefreshAsync(cancellation.Token)
+        Await SilaCloudRuntime.RefreshAsync(cancellation.Token)
         cancellation.Token.ThrowIfCancellationRequested()
-        If Not VelratoCloudRuntime.IsOnline OrElse Not VelratoCloudRuntime.IsReady Then Return False
-        Dim tenantId = VelratoCloudRuntime.Profile.TenantId
-        Dim version = VelratoCloudRuntime.ActivationContextVersion
-        Dim choices = VelratoCloudRuntime.Profile.Companies.
-            Where(Function(c) CanSelectActivationCompany(c, VelratoCloudRuntime.TrustedCloudUtc)).ToList()
+        If Not SilaCloudRuntime.IsOnline OrElse Not SilaCloudRuntime.IsReady Then Return False
+        Dim tenantId = SilaCloudRuntime.Profile.TenantId
+        Dim version = SilaCloudRuntime.ActivationContextVersion
+        Dim choices = SilaCloudRuntime.Profile.Companies.
+            Where(Function(c) CanSelectActivationCompany(c, SilaCloudRuntime.TrustedCloudUtc)).ToList()
         If choices.Count = 0 Then Throw New InvalidOperationException(
             "لا توجد شركة جاهزة للتفعيل في هذا الحساب. اطلب من الدعم تجهيز الشركة الجديدة وإصدار رمز ربطها؛ " &
             "لا تحتاج إلى إعادة تثبيت البرنامج.")
@@ -457,9 +457,9 @@ Public Class FrmCloudTrial
             If selectedCompany Is Nothing Then Return False
             ' The picker is modal, so the account or activation context may have changed while it
             ' was open; the tenant and version captured before it must still match.
-            If Not VelratoCloudRuntime.IsReady OrElse Not VelratoCloudRuntime.IsOnline OrElse
-               VelratoCloudRuntime.Profile.TenantId <> tenantId OrElse
-               VelratoCloudRuntime.ActivationContextVersion <> version Then
+            If Not SilaCloudRuntime.IsReady OrElse Not SilaCloudRuntime.IsOnline OrElse
+               SilaCloudRuntime.Profile.TenantId <> tenantId OrElse
+               SilaCloudRuntime.ActivationContextVersion <> version Then
                 Throw New InvalidOperationException("تغير الحساب؛ أعد اختيار الشركة للتفعيل.")
             End If
             Dim selectedCompanyId = selectedCompany.CompanyId
@@ -467,9 +467,9 @@ Public Class FrmCloudTrial
             ' Re-read by id from the current profile and checked again, since the listed object
             ' may be stale or the trial may have expired while choosing. SingleOrDefault throws if
             ' two companies share the id.
-            selectedCompany = VelratoCloudRuntime.Profile.Companies.SingleOrDefault(
+            selectedCompany = SilaCloudRuntime.Profile.Companies.SingleOrDefault(
                 Function(c) c.CompanyId = selectedCompanyId)
-            If Not CanSelectActivationCompany(selectedCompany, VelratoCloudRuntime.TrustedCloudUtc) Then
+            If Not CanSelectActivationCompany(selectedCompany, SilaCloudRuntime.TrustedCloudUtc) Then
                 Throw New InvalidOperationException("الشركة غير جاهزة للتفعيل. حدّث الحساب ثم أعد المحاولة.")
             End If
             Using activation = New frmActivate(selectedCompany)
@@ -492,7 +492,7 @@ Public Class FrmCloudTrial
                 ValidateLogin()
                 loginStatus.Text = ""
                 ' A pending trial goes straight to provisioning without a new phone check.
-                If VelratoCloudRuntime.PendingTrial Then
+                If SilaCloudRuntime.PendingTrial Then
                     wizard.SelectedPage = ProvisionPage
                     Await ProvisionAsync()
                 Else
@@ -535,12 +535,12 @@ Public Class FrmCloudTrial
         SetBusy(True)
         Dim generation = phoneGeneration
         Try
-            Dim number = VelratoCloudRuntime.NormalizeTrialPhonePreview(contact.Text, Convert.ToString(country.EditValue))
+            Dim number = SilaCloudRuntime.NormalizeTrialPhonePreview(contact.Text, Convert.ToString(country.EditValue))
             ' U+2066 and U+2069 isolate the number as left-to-right text so the digits and plus
             ' sign keep their order inside the right-to-left label.
             destination.Text = "رقم الواتساب: " & ChrW(&H2066) & number & ChrW(&H2069)
-            If context Is Nothing Then context = VelratoCloudRuntime.CreateTrialPhoneContext()
-            Dim attemptId = VelratoCloudRuntime.TrialSendAttempt(number, activity.Text.Trim(), fresh)
+            If context Is Nothing Then context = SilaCloudRuntime.CreateTrialPhoneContext()
+            Dim attemptId = SilaCloudRuntime.TrialSendAttempt(number, activity.Text.Trim(), fresh)
             ' Set before the request, so a failed or cancelled send still counts as attempted and
             ' re-entering the phone page does not send automatically again.
             attempted = True
@@ -636,8 +636,8 @@ Public Class FrmCloudTrial
             If initialPassword Is Nothing Then Return
             SetBusy(True)
             Try
-                Using prepareHold = VelratoCloudRuntime.BeginActivationInteraction(Me)
-                    If Not Await VelratoCloudRuntime.ReleaseTrialClaimAsync(initialPassword, cancellation.Token) Then
+                Using prepareHold = SilaCloudRuntime.BeginActivationInteraction(Me)
+                    If Not Await SilaCloudRuntime.ReleaseTrialClaimAsync(initialPassword, cancellation.Token) Then
                         SetStatus(progressStatus, "لم يعد لهذا الجهاز حجز تجربة سابق؛ تتم إعادة المحاولة.", 1)
                     End If
                 End Using
@@ -662,8 +662,8 @@ Public Class FrmCloudTrial
         Try
             ' A pending trial passes no setup; a new one has its company page validated again
             ' here.
-            setup = If(VelratoCloudRuntime.PendingTrial, Nothing, SelectedSetup())
-            Using prepareHold = VelratoCloudRuntime.BeginActivationInteraction(Me)
+            setup = If(SilaCloudRuntime.PendingTrial, Nothing, SelectedSetup())
+            Using prepareHold = SilaCloudRuntime.BeginActivationInteraction(Me)
                 Await StartTrialRequestAsync(setup)
             End Using
             If Not IsDisposed Then DialogResult = DialogResult.OK
@@ -690,7 +690,7 @@ Public Class FrmCloudTrial
             If IsDisposed OrElse Disposing Then Return
             ' A new phone context and a cleared attempt let the user request a fresh code; sending
             ' is left to the user.
-            context = VelratoCloudRuntime.CreateTrialPhoneContext()
+            context = SilaCloudRuntime.CreateTrialPhoneContext()
             attempted = False
             verification = Nothing
             wizard.SelectedPage = PhonePage

@@ -68,7 +68,7 @@ Public Class FrmCloudTrialPhoneVerification
         SetBusy(True)
 
         Try
-            Dim normalized = VelratoCloudRuntime.NormalizeTrialPhonePreview(phone.Text, Convert.ToString(country.EditValue))
+            Dim normalized = SilaCloudRuntime.NormalizeTrialPhonePreview(phone.Text, Convert.ToString(country.EditValue))
 
             ' No is the default button. Returning here still runs Finally, which clears busy.
             If XtraMessageBox.Show(Me,
@@ -90,7 +90,7 @@ Public Class FrmCloudTrialPhoneVerification
             resendClock.Restart()
             countdown.Start()
 
-            Dim result = Await VelratoCloudRuntime.RequestTrialPhoneAsync(context,
+            Dim result = Await SilaCloudRuntime.RequestTrialPhoneAsync(context,
                                                                         phone.Text,
                                                                         Convert.ToString(country.EditValue),
                                                                         cancellation.Token,
@@ -144,7 +144,7 @@ Public Class FrmCloudTrialPhoneVerification
         SetBusy(True)
 
         Try
-            Dim proof = Await VelratoCloudRuntime.VerifyTrialPhoneAsync(context,
+            Dim proof = Await SilaCloudRuntime.VerifyTrialPhoneAsync(context,
                                                                        challenge.ChallengeId,
                                                                        digits.ToString(),
                                                                        cancellation.Token)

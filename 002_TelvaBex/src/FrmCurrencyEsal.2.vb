@@ -260,7 +260,7 @@ Partial Public Class FrmCurrencyEsal
     End Sub
 
     Private Function PrepareShiftForSave() As Boolean
-        If Not VelratoShiftService.PrepareFinancialShift(Me, ShiftID) Then Return False
+        If Not SilaShiftService.PrepareFinancialShift(Me, ShiftID) Then Return False
         ' Any text that ToDec reads as zero is stored as "0", so the shift field is never left
         ' blank.
         If TelvaBexModule.OBJ.ToDec(ShiftID.Text) = 0 Then

@@ -112,7 +112,7 @@ Partial Public Class FrmEsal
     End Sub
 
     Private Function PrepareShiftForSave() As Boolean
-        If Not VelratoShiftService.PrepareFinancialShift(Me, ShiftID) Then Return False
+        If Not SilaShiftService.PrepareFinancialShift(Me, ShiftID) Then Return False
         ' Any text that OBJ.ToDec reads as zero is stored as 0.
         If OBJ.ToDec(ShiftID.Text) = 0 Then ShiftID.Text = 0
         Return True
@@ -120,7 +120,7 @@ Partial Public Class FrmEsal
 
     Private Function PrepareShiftForExistingReceiptSave() As Boolean
         ' With no shift module, saving goes ahead without a shift check.
-        If Not VelratoShiftService.ShiftModuleAvailable Then Return True
+        If Not SilaShiftService.ShiftModuleAvailable Then Return True
         ' A missing shift column blocks the save rather than saving without a shift.
         If Not VelratoHospitalShiftGuard.ShiftColumnExists("TblEsal") Then
             XtraMessageBox.Show("تعذر التحقق من عمود الوردية في جدول الإيصالات. شغّل ترقية قاعدة البيانات ثم أعد المحاولة", "الورديات", MessageBoxButtons.OK, MessageBoxIcon.Warning)

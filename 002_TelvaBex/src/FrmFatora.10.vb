@@ -202,7 +202,7 @@ Partial Public Class FrmFatora
                     Dim stateStamp = SilaInvoiceLineOrderService.ReadOpeningStamp(connection, transaction, invoice, sheet)
                     Dim orderReady = VelratoDocumentLineOrder.IsReady(connection, transaction, True)
                     Dim orderSql = VelratoDocumentLineOrder.OrderSql(connection, transaction, True, "b")
-                    Dim snapshot = VelratoInvoiceDocumentPostingService.CaptureSnapshot(connection, transaction, invoice, sheet, formType, False)
+                    Dim snapshot = SilaInvoiceDocumentPostingService.CaptureSnapshot(connection, transaction, invoice, sheet, formType, False)
                     For Each sqlQuery In sqlQueries
                         Dim dt As New DataTable()
                         ' One DataTable is added per query in input order, so callers find results
@@ -217,7 +217,7 @@ Partial Public Class FrmFatora
                     Dim manufacturingOutput As DataTable = Nothing
                     Dim manufacturingBatchDocument As VelratoManufacturingBatchDocument = Nothing
                     If formType = 14 Then
-                        manufacturingBatchDocument = VelratoManufacturingBatchService.Load(connection, transaction, invoice, sheet, False)
+                        manufacturingBatchDocument = SilaManufacturingBatchService.Load(connection, transaction, invoice, sheet, False)
                         manufacturingOutput = New DataTable()
                         ' When FatoraKmia is null, the unit quantity falls back to base quantity
                         ' divided by unit factor, e.g. 24 / 12 = 2. NULLIF turns a zero factor

@@ -69,7 +69,7 @@ Public Partial Class FrmFatora
                 End If
             ElseIf useAsyncIO Then
 
-                Dim AsyncSQL As New VelratoDataAccess
+                Dim AsyncSQL As New SilaDataAccess
                 Try
                     AsyncSQL.SQLconn.ConnectionString = TempConn
                     Await AsyncSQL.SqlCommandAsync(SQL)

@@ -27,7 +27,7 @@ Partial Public Class FrmFatora
         Public viz As Object
         Public vja As Object
         Public vjb As Long
-        Public vjc As VelratoDataAccess
+        Public vjc As SilaDataAccess
         Public vjd As Boolean
         Public vje As Object
         Public vjf As Object

@@ -276,7 +276,7 @@ Partial Public Class FrmFatora
         Dim factoryAction As Action(Of SqlConnection, SqlTransaction) = Nothing
         If HasSavedMarbleDetails() AndAlso rawSalePriceEntry Then
             Dim guard = MarbleCompanyGuard(connection, actor, VelratoWorkspaceAuthorizationService.CurrentScopeIdentity())
-            Dim service As New VelratoMarbleFactoryService(connection, actor, guard)
+            Dim service As New SilaMarbleFactoryService(connection, actor, guard)
             ' The drafts are built from the grid and the company index read when the action runs
             ' inside the save transaction, not when it is captured.
             factoryAction = Sub(dbConnection As SqlConnection, dbTransaction As SqlTransaction)
@@ -320,7 +320,7 @@ Partial Public Class FrmFatora
                    ' The factory postings run before the waste probe, on the same connection and
                    ' transaction.
                    If factoryAction IsNot Nothing Then factoryAction(dbConnection, dbTransaction)
-                   Dim guardedService As New VelratoMarbleFactoryService(OBJ.SQLconn.ConnectionString, actor,
+                   Dim guardedService As New SilaMarbleFactoryService(OBJ.SQLconn.ConnectionString, actor,
                                                                       MarbleCompanyGuard(OBJ.SQLconn.ConnectionString, actor, VelratoWorkspaceAuthorizationService.CurrentScopeIdentity()))
                    guardedService.InvokeWasteTranslationProbe(dbConnection, dbTransaction,
                                                               "SELECT 1 FROM dbo.TblMarbleWasteAllocation WHERE FatoraID=" & invoice.ToString(CultureInfo.InvariantCulture) &
@@ -342,7 +342,7 @@ Partial Public Class FrmFatora
         ' A missing or null column reads as 0. The Alertefa column is converted with its own rule.
         If Not line.Table.Columns.Contains(columnName) OrElse line.IsNull(columnName) Then Return 0D
         Dim displayValue = OBJ.ToDec(line(columnName))
-        Return VelratoMarbleFactoryService.StoredSlabValueToCentimetres(displayValue, String.Equals(columnName, "Alertefa", StringComparison.Ordinal))
+        Return SilaMarbleFactoryService.StoredSlabValueToCentimetres(displayValue, String.Equals(columnName, "Alertefa", StringComparison.Ordinal))
     End Function
 
     ''' <summary>

@@ -5,7 +5,7 @@ Partial Public Class FrmFatora
     Inherits DevExpress.XtraEditors.XtraForm
 
     Private Function PrepareShiftForSave() As Boolean
-        If Not VelratoShiftService.PrepareFinancialShift(Me, ShiftID) Then Return False
+        If Not SilaShiftService.PrepareFinancialShift(Me, ShiftID) Then Return False
         ' A shift that reads as zero is written back as the literal 0, so later numeric reads of
         ' ShiftID see a number.
         If OBJ.ToDec(ShiftID.Text, Nothing) = 0 Then ShiftID.Text = 0

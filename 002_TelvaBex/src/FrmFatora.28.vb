@@ -179,7 +179,7 @@ Partial Public Class FrmFatora
             Return ""
         End If
 
-        Dim backOBJ As New VelratoDataAccess
+        Dim backOBJ As New SilaDataAccess
         ' The Using block disposes the connection when it ends, on both the batch path and the
         ' per-statement path.
         Using backOBJ.SQLconn
@@ -257,7 +257,7 @@ Partial Public Class FrmFatora
 
     <Obsolete("S-C320: replaced by the one stock engine (RefreshLegacyInventory); kept only for emergency source rollback.")>
     Private Sub SetItemMelsavelLegacyLoop(ByVal SelectedItemID As Long, ByVal SelectedStoreID As Long, ByVal CalcDocumentWait As Boolean)
-        Dim backOBJ As New VelratoDataAccess
+        Dim backOBJ As New SilaDataAccess
         backOBJ.SQLconn.ConnectionString = OBJ.SQLconn.ConnectionString
         Dim operationSheetSkipSetItemOrHesabMelsavel = Sheet_SkipSetItemOrHesabMelsavel
         Dim operationFatoraID = backOBJ.ToDec(FatoraID.Text, Nothing)
@@ -272,7 +272,7 @@ Partial Public Class FrmFatora
     End Sub
 
     Public Sub SetItemCost(Optional ByVal SelectedFatoraID As Long = 0, Optional ByVal SelectedItemID As Long = 0)
-        Dim backOBJ As New VelratoDataAccess
+        Dim backOBJ As New SilaDataAccess
         backOBJ.SQLconn.ConnectionString = OBJ.SQLconn.ConnectionString
         Dim operationUserID = backOBJ.ToDec(User, Nothing)
         Dim operationEstelamVisible = DonDocumentLable.Visible

@@ -17,7 +17,7 @@ Partial Public Class FrmFatora
         If IsMarbleServiceLine(TempIDNumber) Then Exit Sub
 
         ' The writer is a separate VelratoDataAccess instance pointed at the same database as OBJ.
-        Dim writerDa As New VelratoDataAccess
+        Dim writerDa As New SilaDataAccess
         writerDa.SQLconn.ConnectionString = OBJ.SQLconn.ConnectionString
 
         ' AndAlso binds tighter than OrElse, so this reads as "DonDocumentLable visible, or (a
@@ -276,7 +276,7 @@ Partial Public Class FrmFatora
             context.TreeID = OBJ.ToDec(TreeID.Text, Nothing) AndAlso context.CurrID = OBJ.ToDec(CurrID.Text, Nothing) AndAlso
             String.Equals(context.ConnectionString, OBJ.SQLconn.ConnectionString, StringComparison.Ordinal)
     End Function
-    Private Function AddJournalFieldRow(ByVal writer As VelratoDataAccess, ByVal fields As IEnumerable(Of KeyValuePair(Of String, Object)),
+    Private Function AddJournalFieldRow(ByVal writer As SilaDataAccess, ByVal fields As IEnumerable(Of KeyValuePair(Of String, Object)),
                                         Optional ByVal role As SilaDataAccess.InvoiceJournalLegRole = SilaDataAccess.InvoiceJournalLegRole.Normal,
                                         Optional ByVal neutralPairKey As Long = 0, Optional ByVal costStoreID As Long = 0) As String
         Return writer.StageInvoiceJournalFieldsWithStore(fields, role, neutralPairKey, costStoreID)

@@ -155,7 +155,7 @@ Partial Public Class FrmFatora
                     MyExpiry = ", SlahiaDate=" & Format(CDate(SlahiaD), "yyyy-MM-dd") & ""
                 End If
 
-                Dim ItemNewRowFatoraHaraka = VelratoDataAccess.WithGeneratedExpiryField(VelratoDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                Dim ItemNewRowFatoraHaraka = SilaDataAccess.WithGeneratedExpiryField(SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                     {"FatoraID", OBJ.ToDec(MyFatoraID, Nothing)},
                     {"DocumentType", FormNo},
                     {"TreeCostID", OBJ.ToDec(MyTreeCostID, Nothing)},

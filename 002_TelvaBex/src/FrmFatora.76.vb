@@ -204,7 +204,7 @@ Partial Public Class FrmFatora
         ' so a change is not applied to another document or to a closed form.
         Dim openVersion = _shortcutDocumentVersion
         Dim companyGuard As Action = MarbleCompanyGuard(connectionString, actor, scopeIdentity)
-        Dim service As New VelratoMarbleFactoryService(connectionString, actor, companyGuard)
+        Dim service As New SilaMarbleFactoryService(connectionString, actor, companyGuard)
         Try
             ' The check runs inside the Try so the Catch blocks still report any failure from the
             ' service built above.

@@ -16,7 +16,7 @@ Partial Public Class FrmFatora
     Inherits XtraForm
 
 
-    Private Async Function BuildNewMarbleDraftAsync(ByVal service As VelratoMarbleFactoryService, ByVal invoice As Long, ByVal sheet As Long, ByVal row As DataRow, ByVal guard As Action, ByVal version As Long) As Task(Of VelratoMarbleGroupDraft)
+    Private Async Function BuildNewMarbleDraftAsync(ByVal service As SilaMarbleFactoryService, ByVal invoice As Long, ByVal sheet As Long, ByVal row As DataRow, ByVal guard As Action, ByVal version As Long) As Task(Of VelratoMarbleGroupDraft)
         Dim dr As VelratoMarbleGroupDraft = New VelratoMarbleGroupDraft With {.FatoraID = invoice, .SheetID = sheet, .PieceCount = 1D}
         dr.MaterialLineID = OBJ.ToDec(row("IDNumber"))
         dr.ParcelReference = If(row.IsNull("Alhozma"), String.Empty, Convert.ToString(row("Alhozma")))

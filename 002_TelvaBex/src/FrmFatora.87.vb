@@ -18,7 +18,7 @@ Partial Public Class FrmFatora
         ' The same guard is rerun after each await, so the company scope is checked again once
         ' control returns.
         Dim runOnInvoiceGuard As Action = MarbleCompanyGuard(connectionString, userNumber, ownerCompanyScope)
-        Dim invoiceFactoryService As VelratoMarbleFactoryService = New VelratoMarbleFactoryService(connectionString, userNumber, runOnInvoiceGuard)
+        Dim invoiceFactoryService As SilaMarbleFactoryService = New SilaMarbleFactoryService(connectionString, userNumber, runOnInvoiceGuard)
         Try
 
             ' Nothing happens unless the document ID, the line ID and the exchange rate are all

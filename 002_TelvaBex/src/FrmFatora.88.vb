@@ -70,7 +70,7 @@ Private Async Function DeleteMarbleLineAsync(invoice As Long, sheet As Long, lin
         userNumber = VelratoWorkspaceAuthorizationService.CurrentUserNumber(),
         companyGuard = Me.MarbleCompanyGuard(connectionString, userNumber, VelratoWorkspaceAuthorizationService.CurrentScopeIdentity())
     Try
-        Dim service As New VelratoMarbleFactoryService(connectionString, userNumber, companyGuard)
+        Dim service As New SilaMarbleFactoryService(connectionString, userNumber, companyGuard)
         Dim hasLines As Boolean = Await Task.Run(Function() service.DeleteLine(invoice, sheet, lineID))
         companyGuard()
         ' The delete runs off the UI thread, so the form may now show another invoice or be

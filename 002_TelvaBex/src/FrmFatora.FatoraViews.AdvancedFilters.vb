@@ -126,7 +126,7 @@ Partial Public Class FrmFatora
                 _manufacturingProductsUi.ClearSharedAllocationInputs(Not hasExpense)
             End If
             Dim preview As VelratoManufacturingBatchCostResult =
-                VelratoManufacturingBatchService.PreviewCosts(
+                SilaManufacturingBatchService.PreviewCosts(
                     GetManufacturingBatchOutputs(),
                     movements,
                     _manufacturingBatchDocument.Contributions,

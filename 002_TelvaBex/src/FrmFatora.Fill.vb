@@ -82,7 +82,7 @@ Partial Public Class FrmFatora
                 End If
             End If
 
-            Dim factory As New VelratoMarbleFactoryService(connection, userNumber, postingGuard)
+            Dim factory As New SilaMarbleFactoryService(connection, userNumber, postingGuard)
             If useAsyncIO Then
                 Await Task.Run(
                     Sub()

@@ -59,7 +59,7 @@ Partial Public Class FrmFinalReport
     ''' Leaves are accounts whose TreeID never appears as any account's TreeParentID. Only these are
     ''' recomputed after every balance is zeroed.
     ''' </summary>
-    Private Sub PrepareFinalAccountBalances(ByVal database As VelratoDataAccess, ByVal refreshInventory As Boolean)
+    Private Sub PrepareFinalAccountBalances(ByVal database As SilaDataAccess, ByVal refreshInventory As Boolean)
         Dim leaves As DataTable = database.GetDataTable("SELECT TreeID FROM TblTree WHERE TreeID NOT IN (SELECT TreeParentID FROM TblTree)")
         ' This message does not stop the method. With no leaves, balances are still zeroed and the
         ' refresh receives an empty list.

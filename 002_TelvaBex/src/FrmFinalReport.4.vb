@@ -237,7 +237,7 @@ Partial Public Class FrmFinalReport
         Dim periodDate As Date = CDate(FromDate.EditValue).Date
         Dim periodToDate As Date = CDate(ToDate.EditValue).Date
         ' A result of 0 means no annual period matches these exact dates.
-        periodID = VelratoFinancialStatementsService.FindAnnualPeriod(periodDate, periodToDate)
+        periodID = SilaFinancialStatementsService.FindAnnualPeriod(periodDate, periodToDate)
         If periodID = 0 Then
             XtraMessageBox.Show("لا توجد فترة مالية سنوية معرفة بهذه التواريخ. افتح القوائم المالية وأنشئ الفترة ثم أعدها واعتمدها.", "الترحيل", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             OpenFinancialStatementsForTarheel(periodDate, periodToDate)
@@ -247,7 +247,7 @@ Partial Public Class FrmFinalReport
         ' The period must pass the readiness check, which requires an approved package matching
         ' the current entries. On failure the statements screen is opened so the user can prepare
         ' and approve the package.
-        Dim statusResult As SilaFinancialOperationResult = VelratoFinancialStatementsService.ValidateTarheelReady(periodID)
+        Dim statusResult As SilaFinancialOperationResult = SilaFinancialStatementsService.ValidateTarheelReady(periodID)
         If Not statusResult.Success Then
             XtraMessageBox.Show(statusResult.Message & vbCrLf & "يجب اعتماد حزمة مطابقة لبصمة القيود الحالية قبل ترحيل الأرصدة.", "الترحيل", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             OpenFinancialStatementsForTarheel(periodDate, periodToDate)
@@ -525,7 +525,7 @@ WHERE ISNULL(Del,0)<>1"
         If CanOpenFiscalClosingWizard() Then
             Dim initialPeriodID As Long
             ' The period ID stays 0 when either date is missing or no annual period matches.
-            If IsDate(FromDate.EditValue) AndAlso IsDate(ToDate.EditValue) Then initialPeriodID = VelratoFinancialStatementsService.FindAnnualPeriod(CDate(FromDate.EditValue).Date, CDate(ToDate.EditValue).Date)
+            If IsDate(FromDate.EditValue) AndAlso IsDate(ToDate.EditValue) Then initialPeriodID = SilaFinancialStatementsService.FindAnnualPeriod(CDate(FromDate.EditValue).Date, CDate(ToDate.EditValue).Date)
             ' Using disposes the wizard once the modal dialog closes.
             Using closeWizard As New FrmFiscalYearClosingWizard() With {
                 .InitialPeriodID = initialPeriodID,

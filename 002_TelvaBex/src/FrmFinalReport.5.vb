@@ -82,7 +82,7 @@ Partial Public Class FrmFinalReport
                             ' Online uses CnServer. A non-empty name_sa means SQL authentication,
                             ' otherwise Windows authentication. All three point at Company_db,
                             ' where the COMPANY list lives.
-                            If VelratoCloudRuntime.IsOnline Then
+                            If SilaCloudRuntime.IsOnline Then
                                 str_connection_config = VelratoConnectionSettings.CnServer
                             ElseIf Not Object.Equals(VelratoConnectionSettings.name_sa, "") Then
                                 str_connection_config = "Data Source=" + VelratoConnectionSettings.server_name + ";Initial Catalog=" + VelratoConnectionSettings.Company_db + ";User ID=" + VelratoConnectionSettings.name_sa + ";password=" + VelratoConnectionSettings.pas_sa + ";Integrated Security=false"
@@ -481,7 +481,7 @@ UPDATE TblItem SET ItemMelsavel=0
                             ' The period is marked closed only when every earlier step returned an
                             ' empty error text. acc_melsavel_od_id is the value passed through
                             ' ValidateFinancialPackageForTarheel.
-                            Dim mark_done_error As String = VelratoFinancialStatementsService.MarkTarheelCompleted(acc_melsavel_od_id)
+                            Dim mark_done_error As String = SilaFinancialStatementsService.MarkTarheelCompleted(acc_melsavel_od_id)
                             If mark_done_error.Trim <> "" Then
                                 XtraMessageBox.Show("تم ترحيل الحركة، لكن تعذر تعليم الفترة المالية بأنها مرحلة:" & vbNewLine & mark_done_error, "الترحيل", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                                 Exit Sub
@@ -703,7 +703,7 @@ UPDATE TblItem SET ItemMelsavel=0
                                     End If
                                     ' Items with zero quantity in this store are not written.
                                     If fatoraKmia <> 0 Then
-                                        ERR = OBJ.AddFieldRow("TblFatoraHaraka", VelratoDataAccess.WithGeneratedExpiryField(
+                                        ERR = OBJ.AddFieldRow("TblFatoraHaraka", SilaDataAccess.WithGeneratedExpiryField(
                                             New Dictionary(Of String, Object) From {{"FatoraID", OBJ.ToDec(FatoraID)},
                                                                                 {"DocumentType", DocumentTypeForSearch},
                                                                                 {"TreeCostID", OBJ.ToDec(TreeCostID)},

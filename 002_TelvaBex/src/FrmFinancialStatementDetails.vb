@@ -58,7 +58,7 @@ Public Class FrmFinancialStatementDetails
         If Not String.IsNullOrWhiteSpace(DetailsTitle) Then
             TitleLabel.Text = DetailsTitle.Trim()
         End If
-        GridDetails.DataSource = If(Details, VelratoFinancialStatementsService.CreateDetailsTable())
+        GridDetails.DataSource = If(Details, SilaFinancialStatementsService.CreateDetailsTable())
         MovementType.Properties.Items.Clear()
         ' Keep this order in step with MovementCodes.
         MovementType.Properties.Items.AddRange(New Object() {
@@ -113,7 +113,7 @@ Public Class FrmFinancialStatementDetails
 
         ' Classification is keyed by the line's IDNumber, not QaidID, so it tags one journal line
         ' rather than the whole entry.
-        Dim ErrorText As String = VelratoFinancialStatementsService.SaveEquityMovementClassification(Convert.ToInt64(OBJ.ToDec(ViewDetails.GetRowCellValue(ViewDetails.FocusedRowHandle, "IDNumber"), Nothing)),
+        Dim ErrorText As String = SilaFinancialStatementsService.SaveEquityMovementClassification(Convert.ToInt64(OBJ.ToDec(ViewDetails.GetRowCellValue(ViewDetails.FocusedRowHandle, "IDNumber"), Nothing)),
                                                                    MovementCodes(MovementType.SelectedIndex),
                                                                    MovementNote.Text)
         ' An empty or blank error text means the save succeeded.

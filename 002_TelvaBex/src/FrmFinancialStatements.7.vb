@@ -68,7 +68,7 @@ Partial Public Class FrmFinancialStatements
             Exit Sub
         End If
 
-        Dim details As DataTable = VelratoFinancialStatementsService.GetLineDetails(_currentRequest, statementCode, lineCode, lineKey, _currentScope)
+        Dim details As DataTable = SilaFinancialStatementsService.GetLineDetails(_currentRequest, statementCode, lineCode, lineKey, _currentScope)
         Dim statementDetailsDialog As New FrmFinancialStatementDetails() With {
             .Details = details,
             .DetailsTitle = lineName

@@ -24,7 +24,7 @@ Partial Public Class FrmFiscalYearClosingWizard
                 Try
                     ' Analysis runs off the UI thread; its exception is captured so the serial
                     ' check below still decides whether to report it.
-                    result = Await Task.Run(Function() VelratoFiscalYearClosingService.Analyze(request))
+                    result = Await Task.Run(Function() SilaFiscalYearClosingService.Analyze(request))
                 Catch ex As Exception
                     analysisError = ex
                 End Try
@@ -148,7 +148,7 @@ Partial Public Class FrmFiscalYearClosingWizard
         Dim backupPreparation As SilaFiscalYearBackupPreparationResult = Nothing
         Try
             ShowWait()
-            backupPreparation = Await Task.Run(Function() VelratoFiscalYearClosingService.PrepareBackupData())
+            backupPreparation = Await Task.Run(Function() SilaFiscalYearClosingService.PrepareBackupData())
         Catch ex As Exception
             HideWait()
             FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر اختبار النسخ الاحتياطي.", ex,
@@ -201,7 +201,7 @@ Partial Public Class FrmFiscalYearClosingWizard
             ShowWait()
             Dim request = BuildRequest(approved, approvalText, True, True, backupPreparation)
             Dim r As VelratoFiscalYearClosingResult =
-                Await Task.Run(Function() VelratoFiscalYearClosingService.Execute(request))
+                Await Task.Run(Function() SilaFiscalYearClosingService.Execute(request))
             HideWait()
             ' Replace the grid only when execution returned steps; otherwise the analysis rows
             ' stay visible.

@@ -134,7 +134,7 @@ Partial Public Class FrmItemJard
         End Try
 
         ' False means no usable shift was prepared, and the save stops.
-        If Not VelratoShiftService.PrepareOperationalShift(Me, ShiftID, "تسوية جردية") Then Return False
+        If Not SilaShiftService.PrepareOperationalShift(Me, ShiftID, "تسوية جردية") Then Return False
         If OBJ.ToDec(ShiftID.Text) = 0 Then ShiftID.Text = 0
         Return True
     End Function

@@ -153,17 +153,17 @@ Partial Public Class FrmItemJardMemo
         ' loaded by store, cost centre and sheet.
         If request.SessionID <> 0 Then
             If request.Deleted Then
-                table = VelratoItemJardMemoService.LoadDeletedDocumentLines(request.SessionID, "All", Nothing, Nothing, Nothing)
+                table = SilaItemJardMemoService.LoadDeletedDocumentLines(request.SessionID, "All", Nothing, Nothing, Nothing)
             Else
-                table = VelratoItemJardMemoService.LoadStockItemsForSession(request.SessionID, "All", Nothing, Nothing, Nothing)
+                table = SilaItemJardMemoService.LoadStockItemsForSession(request.SessionID, "All", Nothing, Nothing, Nothing)
             End If
         Else
-            table = VelratoItemJardMemoService.LoadStockItems(request.StoreID, request.TreeCostID, request.TreeCostName, request.SheetID, 0L, "All", Nothing, Nothing, Nothing)
+            table = SilaItemJardMemoService.LoadStockItems(request.StoreID, request.TreeCostID, request.TreeCostName, request.SheetID, 0L, "All", Nothing, Nothing, Nothing)
         End If
 
         ' Book balances are applied only to live lines, not to deleted ones.
         If Not request.Deleted Then
-            VelratoItemJardMemoService.ApplyLedgerBookBalances(table, request.StoreID, Nothing)
+            SilaItemJardMemoService.ApplyLedgerBookBalances(table, request.StoreID, Nothing)
         End If
 
         Dim lookups As DataSet = Nothing
@@ -171,7 +171,7 @@ Partial Public Class FrmItemJardMemo
         ' Without fresh lookups, the item codes passed in are reused and the result's Lookups
         ' stays Nothing.
         If request.NeedLookups Then
-            lookups = VelratoItemJardMemoService.LoadScreenScanLookups(request.StoreID)
+            lookups = SilaItemJardMemoService.LoadScreenScanLookups(request.StoreID)
             codes = ReadItemCodes(lookups)
         End If
 

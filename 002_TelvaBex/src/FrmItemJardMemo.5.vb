@@ -211,14 +211,14 @@ Partial Public Class FrmItemJardMemo
         If chunk(0).FullSave Then
             Dim fullRequest As SaveRequest = chunk(0)
             Try
-                outcome.Warnings.AddRange(VelratoItemJardMemoService.SaveLineWithWarnings(sessionNo, fullRequest.ItemID, fullRequest.UnitID, fullRequest.Quantity, fullRequest.SlahiaText, "Manual", "", fullRequest.ItemName, "", "", fullRequest.ItemAlwasf, fullRequest.ItemCost))
+                outcome.Warnings.AddRange(SilaItemJardMemoService.SaveLineWithWarnings(sessionNo, fullRequest.ItemID, fullRequest.UnitID, fullRequest.Quantity, fullRequest.SlahiaText, "Manual", "", fullRequest.ItemName, "", "", fullRequest.ItemAlwasf, fullRequest.ItemCost))
                 outcome.Saved.Add(fullRequest.Key)
             Catch ex As Exception
                 outcome.Errors(fullRequest.Key) = ShortReason(ex)
             End Try
         Else
             Try
-                outcome.Warnings.AddRange(VelratoItemJardMemoService.SaveLinesBatchWithWarnings(sessionNo, BuildBatchLines(chunk), "Manual", Nothing).Warnings)
+                outcome.Warnings.AddRange(SilaItemJardMemoService.SaveLinesBatchWithWarnings(sessionNo, BuildBatchLines(chunk), "Manual", Nothing).Warnings)
                 For Each savedRequest As SaveRequest In chunk
                     outcome.Saved.Add(savedRequest.Key)
                 Next
@@ -231,7 +231,7 @@ Partial Public Class FrmItemJardMemo
                 Else
                     For Each lineRequest As SaveRequest In chunk
                         Try
-                            outcome.Warnings.AddRange(VelratoItemJardMemoService.SaveLinesBatchWithWarnings(sessionNo, BuildBatchLines(New List(Of SaveRequest) From {lineRequest}), "Manual", Nothing).Warnings)
+                            outcome.Warnings.AddRange(SilaItemJardMemoService.SaveLinesBatchWithWarnings(sessionNo, BuildBatchLines(New List(Of SaveRequest) From {lineRequest}), "Manual", Nothing).Warnings)
                             outcome.Saved.Add(lineRequest.Key)
                         Catch lineEx As Exception
                             outcome.Errors(lineRequest.Key) = ShortReason(lineEx)
@@ -245,7 +245,7 @@ Partial Public Class FrmItemJardMemo
         Try
             ' Rows are reloaded by ItemID, so every unit row of a saved item comes back. A failed
             ' reload leaves the saves counted and only sets RefreshFailed.
-            outcome.Rows = VelratoItemJardMemoService.LoadItemRowsForSession(sessionNo, chunk.Select(Function(request) request.ItemID))
+            outcome.Rows = SilaItemJardMemoService.LoadItemRowsForSession(sessionNo, chunk.Select(Function(request) request.ItemID))
         Catch ex As Exception
             outcome.RefreshFailed = True
         End Try

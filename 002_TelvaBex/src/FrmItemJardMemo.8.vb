@@ -141,7 +141,7 @@ Partial Public Class FrmItemJardMemo
         End If
         ' The classification is sent only when labels are enabled, otherwise Nothing.
         ' SavedClassification is then set to the editor level either way.
-        Dim newSessionID As Long = VelratoItemJardMemoService.CreateSessionWithClassification(OBJ.ToDec(SheetID.Text), OBJ.ToDec(StoreID.Text), OBJ.ToDec(TreeCostID.Text), OBJ.ToDec(ShiftID.Text), "", If(SilaDocumentClassification.LabelEnabled, CType(ClassificationEditor.Level, SilaDocumentClassificationLevel?), Nothing))
+        Dim newSessionID As Long = SilaItemJardMemoService.CreateSessionWithClassification(OBJ.ToDec(SheetID.Text), OBJ.ToDec(StoreID.Text), OBJ.ToDec(TreeCostID.Text), OBJ.ToDec(ShiftID.Text), "", If(SilaDocumentClassification.LabelEnabled, CType(ClassificationEditor.Level, SilaDocumentClassificationLevel?), Nothing))
         SavedClassification = ClassificationEditor.Level
         SessionID.Text = newSessionID.ToString
         ' Clears every value carried over from the previous session, so approval, document and

@@ -94,7 +94,7 @@ Partial Public Class FrmLogin
                 If MigrationResult.Status = SilaItemMasterMigrationStatus.Success _
                    AndAlso MigrationResult.BackupUnavailable Then
                     ' When online, a missing backup is only traced and no dialog is shown.
-                    If VelratoCloudRuntime.IsOnline Then
+                    If SilaCloudRuntime.IsOnline Then
                         Trace.TraceWarning("VELRATO_MIGRATION_BACKUP_UNAVAILABLE_CLOUD")
                     Else
                         XtraMessageBox.Show(

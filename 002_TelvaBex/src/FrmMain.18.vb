@@ -232,7 +232,7 @@ Partial Public Class FrmMain
     Private Sub ApplyShiftSettingGroupGate()
         ' The shift buttons are hidden when either the "Shifts" scope is denied or the current
         ' user is not a shift employee.
-        If Not PermissionScopeAllowed("Shifts") OrElse Not VelratoShiftService.IsCurrentUserShiftEmployee() Then
+        If Not PermissionScopeAllowed("Shifts") OrElse Not SilaShiftService.IsCurrentUserShiftEmployee() Then
             HideShiftSettingGroup()
         End If
     End Sub
@@ -504,11 +504,11 @@ Partial Public Class FrmMain
                 End Try
                 ' The shift schema and the current user's shift security are loaded before the
                 ' ribbon is prepared and before the open-shift prompt.
-                VelratoShiftService.EnsureShiftSchema()
-                VelratoShiftService.RefreshCurrentUserSecurity()
+                SilaShiftService.EnsureShiftSchema()
+                SilaShiftService.RefreshCurrentUserSecurity()
                 PrepareAuthenticatedRibbon(VelratoMainShellModeResolver.Resolve())
                 RunFixedAssetAutoDepreciationCheckOnce()
-                VelratoShiftService.PromptOpenShiftAfterLogin(Me)
+                SilaShiftService.PromptOpenShiftAfterLogin(Me)
 
                 If OBJ.ToDec(User, Nothing) = 0 Then
                     BarQuery.Visibility = CType(-1, BarItemVisibility)

@@ -72,7 +72,7 @@ Partial Public Class FrmMain
             ' Returns while LogoutTimer is disabled, so a sign-out in progress is not affected by
             ' a new interval.
             If Me.IsDisposed OrElse Not LogoutTimer.Enabled Then Return
-            Dim cloudReachable = (VelratoCloudRuntime.IsOnline OrElse VelratoServiceJobClient.DeskSlimmingCachedOn(OBJ.SQLconn.ConnectionString))
+            Dim cloudReachable = (SilaCloudRuntime.IsOnline OrElse VelratoServiceJobClient.DeskSlimmingCachedOn(OBJ.SQLconn.ConnectionString))
             Dim nowUtc = DateTime.UtcNow
             ' An unset _lastSessionSignalUtc equals DateTime.MinValue and is passed on as
             ' Long.MaxValue, meaning no signal yet. A signal 90 seconds ago gives 90000.

@@ -63,7 +63,7 @@ Partial Public Class FrmMain
             pollVersion = _sessionPollVersion
             cacheKeyAtPoll = VelratoSessionContext.Current.CacheKey
             userAtPoll = OBJ.ToDec(User, Nothing)
-            forceSettingsOnly = VelratoCloudRuntime.IsOnline
+            forceSettingsOnly = SilaCloudRuntime.IsOnline
             lockedSessionId = VelratoUserSingleSession.CurrentSessionId
             watchingLocked = VelratoUserSingleSession.IsWatching(userAtPoll)
             If forceSettingsOnly Then

@@ -225,14 +225,14 @@ Partial Public Class FrmManufacturingDemandPreview
         If page <= 0 Then page = Convert.ToInt64(book("RawStoreID"), Globalization.CultureInfo.InvariantCulture)
         ' The result of this call for (0, 0) alone decides whether both store editors are
         ' editable.
-        Dim canChangeStore = VelratoManufacturingBatchService.CanUseOutputStore(0, 0)
+        Dim canChangeStore = SilaManufacturingBatchService.CanUseOutputStore(0, 0)
         _rawStore.Properties.ReadOnly = Not canChangeStore
         _storeEditor.ReadOnly = Not canChangeStore
         ' The note is cleared on every call, so it reflects only the lines moved by this pass.
         _storePolicyNote = Nothing
         If _preview IsNot Nothing Then
             For Each line In _preview.Rows
-                If page > 0 AndAlso Not VelratoManufacturingBatchService.CanUseOutputStore(page, line.StoreID) Then
+                If page > 0 AndAlso Not SilaManufacturingBatchService.CanUseOutputStore(page, line.StoreID) Then
                     ' Any line whose store fails the check is moved to the book's store, and the
                     ' note is set once for the whole pass.
                     line.StoreID = page

@@ -352,7 +352,7 @@ Public Class FrmOrderPricing
                                             Using transaction As SqlClient.SqlTransaction = _
                                                 connection.BeginTransaction(IsolationLevel.ReadCommitted)
                                                 Dim outcome As VelratoOrderPricingResult = If(isBranch, _
-                                                    VelratoBranchOutbox.PriceOrderAtBranch( _
+                                                    SilaBranchOutbox.PriceOrderAtBranch( _
                                                         connection, transaction, _sheetId, _fatoraId, _
                                                         prices, Actor, Nothing), _
                                                     VelratoOrderPricingService.PriceOrder( _

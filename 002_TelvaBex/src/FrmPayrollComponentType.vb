@@ -122,7 +122,7 @@ Public Class FrmPayrollComponentType
     End Sub
 
     Private Sub LoadGrid()
-        Grid.DataSource = VelratoPayrollService.PayrollComponentTypesAdminTable()
+        Grid.DataSource = SilaPayrollService.PayrollComponentTypesAdminTable()
         ' Re-applied on every load so a refresh cannot leave the grid editable.
         View.OptionsBehavior.Editable = False
         ApplyGridViewLayout()
@@ -218,7 +218,7 @@ Public Class FrmPayrollComponentType
             Dim row = TryCast(View.GetFocusedRow, DataRowView)
             ' Exit Sub leaves the current inputs untouched and also skips ReportLoaded below.
             If row Is Nothing Then Exit Sub
-            _componentTypeId = VelratoPayrollService.ToLong(row("PayrollComponentTypeID"))
+            _componentTypeId = SilaPayrollService.ToLong(row("PayrollComponentTypeID"))
             TxtCode.Text = Convert.ToString(row("ComponentCode"))
             TxtName.Text = Convert.ToString(row("ComponentName"))
             FendaTraedAssetUiSupport.SetComboValue(CmbSource, Convert.ToString(row("ComponentSource")))
@@ -231,21 +231,21 @@ Public Class FrmPayrollComponentType
             FendaTraedAssetUiSupport.SetComboValue(CmbPostMode, Convert.ToString(row("PostMode")))
             ' Only three decimals are shown; 12.34567 appears as 12.346. Save reads the text back,
             ' so saving a loaded row stores the rounded value. The rate keeps six decimals.
-            TxtDefaultAmount.Text = VelratoPayrollService.ToDecimalSafe(row("DefaultAmount")).ToString("0.###")
-            TxtDefaultRate.Text = VelratoPayrollService.ToDecimalSafe(row("DefaultRate")).ToString("0.######")
-            TxtDebitTreeID.Text = VelratoPayrollService.ToLong(row("DebitTreeID")).ToString
-            TxtCreditTreeID.Text = VelratoPayrollService.ToLong(row("CreditTreeID")).ToString
+            TxtDefaultAmount.Text = SilaPayrollService.ToDecimalSafe(row("DefaultAmount")).ToString("0.###")
+            TxtDefaultRate.Text = SilaPayrollService.ToDecimalSafe(row("DefaultRate")).ToString("0.######")
+            TxtDebitTreeID.Text = SilaPayrollService.ToLong(row("DebitTreeID")).ToString
+            TxtCreditTreeID.Text = SilaPayrollService.ToLong(row("CreditTreeID")).ToString
             ' RowText returns blank when the table has no such name column, instead of throwing as
             ' the plain indexer would.
             CmbDebitTreeName.Text = RowText(row, "DebitTreeName")
             CmbCreditTreeName.Text = RowText(row, "CreditTreeName")
-            TxtSortNo.Text = VelratoPayrollService.ToLong(row("SortNo")).ToString
+            TxtSortNo.Text = SilaPayrollService.ToLong(row("SortNo")).ToString
             ' Any nonzero stored flag checks the box.
-            ChkRequiresAccount.Checked = VelratoPayrollService.ToLong(row("RequiresAccount")) <> 0
-            ChkManualAllowed.Checked = VelratoPayrollService.ToLong(row("IsManualAllowed")) <> 0
-            ChkRecurring.Checked = VelratoPayrollService.ToLong(row("IsRecurring")) <> 0
-            ChkAffectsNet.Checked = VelratoPayrollService.ToLong(row("AffectsNet")) <> 0
-            ChkActive.Checked = VelratoPayrollService.ToLong(row("IsActive")) <> 0
+            ChkRequiresAccount.Checked = SilaPayrollService.ToLong(row("RequiresAccount")) <> 0
+            ChkManualAllowed.Checked = SilaPayrollService.ToLong(row("IsManualAllowed")) <> 0
+            ChkRecurring.Checked = SilaPayrollService.ToLong(row("IsRecurring")) <> 0
+            ChkAffectsNet.Checked = SilaPayrollService.ToLong(row("AffectsNet")) <> 0
+            ChkActive.Checked = SilaPayrollService.ToLong(row("IsActive")) <> 0
             TxtNote.Text = Convert.ToString(row("TypeNote"))
         End Using
         ' Reported only after the loading scope has closed.
@@ -265,7 +265,7 @@ Public Class FrmPayrollComponentType
     ''' LoadFocusedRow. A blank default direction leaves the current direction as it is.
     ''' </summary>
     Private Sub CmbType_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CmbType.SelectedIndexChanged
-        Dim defaultDirection = VelratoPayrollService.PayrollComponentDefaultDirection(FendaTraedAssetUiSupport.ComboText(CmbType))
+        Dim defaultDirection = SilaPayrollService.PayrollComponentDefaultDirection(FendaTraedAssetUiSupport.ComboText(CmbType))
         If defaultDirection.Trim <> "" Then
             FendaTraedAssetUiSupport.SetComboValue(CmbDirection, defaultDirection)
         End If
@@ -275,7 +275,7 @@ Public Class FrmPayrollComponentType
         Dim operation = SaveStatus.BeginOperation()
         ' CInt throws OverflowException when the sort number is outside the Int32 range, before
         ' anything is sent to the service.
-        Dim error_text = VelratoPayrollService.SavePayrollComponentType(_componentTypeId, TxtCode.Text, TxtName.Text,
+        Dim error_text = SilaPayrollService.SavePayrollComponentType(_componentTypeId, TxtCode.Text, TxtName.Text,
                                                                     FendaTraedAssetUiSupport.ComboText(CmbSource),
                                                                     FendaTraedAssetUiSupport.ComboText(CmbType),
                                                                     FendaTraedAssetUiSupport.ComboText(CmbDirection),
@@ -312,7 +312,7 @@ Public Class FrmPayrollComponentType
         If _componentTypeId = 0 Then LoadFocusedRow()
         ' Only No cancels. Any other result of the dialog proceeds to delete.
         If _componentTypeId <> 0 AndAlso DevExpress.XtraEditors.XtraMessageBox.Show("حذف بند المرتبات المحدد؟", Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.No Then
-            Dim error_text = VelratoPayrollService.DeletePayrollComponentType(_componentTypeId)
+            Dim error_text = SilaPayrollService.DeletePayrollComponentType(_componentTypeId)
             If error_text.Trim <> "" Then
                 FrmVelratoErrorDetails.ShowOpaqueFailure(
                     "تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
@@ -404,11 +404,11 @@ Public Class FrmPayrollComponentType
     End Function
 
     Private Function DecValue(edit As DevExpress.XtraEditors.TextEdit) As Decimal
-        Return VelratoPayrollService.ToDecimalSafe(edit.Text)
+        Return SilaPayrollService.ToDecimalSafe(edit.Text)
     End Function
 
     Private Function LongValue(edit As DevExpress.XtraEditors.TextEdit) As Long
-        Return VelratoPayrollService.ToLong(edit.Text)
+        Return SilaPayrollService.ToLong(edit.Text)
     End Function
 
     Private Sub View_CustomColumnDisplayText(sender As Object, e As DevExpress.XtraGrid.Views.Base.CustomColumnDisplayTextEventArgs) Handles View.CustomColumnDisplayText
@@ -421,7 +421,7 @@ Public Class FrmPayrollComponentType
                 e.DisplayText = TranslatePayrollValue(e.Column.FieldName, Convert.ToString(e.Value))
             Case "RequiresAccount", "IsManualAllowed", "IsRecurring", "AffectsNet", "IsActive"
                 ' Flags are stored as numbers; any nonzero value shows as yes.
-                e.DisplayText = If(VelratoPayrollService.ToLong(e.Value) <> 0, "نعم", "لا")
+                e.DisplayText = If(SilaPayrollService.ToLong(e.Value) <> 0, "نعم", "لا")
         End Select
     End Sub
 

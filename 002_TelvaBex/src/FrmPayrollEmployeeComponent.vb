@@ -59,12 +59,12 @@ Public Class FrmPayrollEmployeeComponent
 
     Private Sub LoadComponentTypes()
         CmbComponentType.Properties.Items.Clear()
-        _componentTypes = VelratoPayrollService.PayrollEmployeeComponentTypesTable()
+        _componentTypes = SilaPayrollService.PayrollEmployeeComponentTypesTable()
         If Not _componentTypes Is Nothing Then
             For Each row As DataRow In _componentTypes.Rows
                 ' The id is stored as text in the combo item and compared through ToLong, so "7"
                 ' and "07" match.
-                Dim typeId As String = VelratoPayrollService.ToLong(row("PayrollComponentTypeID")).ToString()
+                Dim typeId As String = SilaPayrollService.ToLong(row("PayrollComponentTypeID")).ToString()
                 Dim name As String = TranslatePayrollValue("ComponentName", Convert.ToString(row("ComponentName")))
                 CmbComponentType.Properties.Items.Add(New FendaTraedAssetComboItem(typeId, name))
             Next
@@ -99,7 +99,7 @@ Public Class FrmPayrollEmployeeComponent
     Private Sub LoadGrid()
         ' Rebinding rebuilds the columns, so captions, visibility and widths are reapplied on
         ' every load.
-        Grid.DataSource = VelratoPayrollService.PayrollEmployeeComponentsTable()
+        Grid.DataSource = SilaPayrollService.PayrollEmployeeComponentsTable()
         View.OptionsBehavior.Editable = False
         ApplyGridViewLayout()
 
@@ -189,7 +189,7 @@ Public Class FrmPayrollEmployeeComponent
         Dim frm As New FrmSearchTree
         ' The search is limited to TblTree rows that satisfy the effective payroll salary
         ' condition.
-        frm.SQLConditional = " WHERE a.TreeID IN (SELECT TreeID FROM TblTree WHERE " & VelratoPayrollService.EffectivePayrollSalaryWhere("") & ")"
+        frm.SQLConditional = " WHERE a.TreeID IN (SELECT TreeID FROM TblTree WHERE " & SilaPayrollService.EffectivePayrollSalaryWhere("") & ")"
         frm.ChildOnly = False
         frm.PrepareForDialog(Nothing)
         frm.ShowDialog()
@@ -213,13 +213,13 @@ Public Class FrmPayrollEmployeeComponent
 
     Private Sub BtnSave_Click(sender As Object, e As EventArgs) Handles BtnSave.Click
         Dim operation As SilaSaveStatusOperation = SaveStatus.BeginOperation()
-        Dim resultId As String = VelratoPayrollService.SavePayrollEmployeeComponent(
+        Dim resultId As String = SilaPayrollService.SavePayrollEmployeeComponent(
             _employeeComponentId,
             _treeId,
             SelectedComponentTypeID(),
-            VelratoPayrollService.ToDecimalSafe(TxtAmount.Text),
-            VelratoPayrollService.ToDecimalSafe(TxtRate.Text),
-            VelratoPayrollService.ToDecimalSafe(TxtQuantity.Text),
+            SilaPayrollService.ToDecimalSafe(TxtAmount.Text),
+            SilaPayrollService.ToDecimalSafe(TxtRate.Text),
+            SilaPayrollService.ToDecimalSafe(TxtQuantity.Text),
             NullableDate(DateFrom),
             NullableDate(DateTo),
             ChkActive.Checked,
@@ -247,7 +247,7 @@ Public Class FrmPayrollEmployeeComponent
         If _employeeComponentId = 0 Then LoadFocusedRow()
         If _employeeComponentId = 0 Then Exit Sub
         If XtraMessageBox.Show("حذف بند الموظف المحدد؟", Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.No Then Exit Sub
-        Dim deletedId As String = VelratoPayrollService.DeletePayrollEmployeeComponent(_employeeComponentId)
+        Dim deletedId As String = SilaPayrollService.DeletePayrollEmployeeComponent(_employeeComponentId)
         If deletedId.Trim() <> "" Then
             FrmVelratoErrorDetails.ShowOpaqueFailure(
                 "تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
@@ -273,18 +273,18 @@ Public Class FrmPayrollEmployeeComponent
             ' Set before any field is filled so the type-change and value-change handlers skip
             ' defaults and recalculation while the row is half-loaded.
             _loadingRow = True
-            _employeeComponentId = VelratoPayrollService.ToLong(rowView("EmployeeComponentID"))
-            _treeId = VelratoPayrollService.ToLong(rowView("TreeID"))
+            _employeeComponentId = SilaPayrollService.ToLong(rowView("EmployeeComponentID"))
+            _treeId = SilaPayrollService.ToLong(rowView("TreeID"))
             TxtEmployee.Text = Convert.ToString(rowView("EmployeeName"))
-            SelectComponentType(VelratoPayrollService.ToLong(rowView("PayrollComponentTypeID")))
-            TxtAmount.Text = VelratoPayrollService.ToDecimalSafe(rowView("Amount")).ToString("0.###")
-            TxtRate.Text = VelratoPayrollService.ToDecimalSafe(rowView("Rate")).ToString("0.######")
-            TxtQuantity.Text = VelratoPayrollService.ToDecimalSafe(rowView("Quantity")).ToString("0.###")
+            SelectComponentType(SilaPayrollService.ToLong(rowView("PayrollComponentTypeID")))
+            TxtAmount.Text = SilaPayrollService.ToDecimalSafe(rowView("Amount")).ToString("0.###")
+            TxtRate.Text = SilaPayrollService.ToDecimalSafe(rowView("Rate")).ToString("0.######")
+            TxtQuantity.Text = SilaPayrollService.ToDecimalSafe(rowView("Quantity")).ToString("0.###")
             ' DBNull is turned into Nothing so the date editor shows empty instead of failing on
             ' the value.
             DateFrom.EditValue = If(IsDBNull(rowView("DateFrom")), Nothing, rowView("DateFrom"))
             DateTo.EditValue = If(IsDBNull(rowView("DateTo")), Nothing, rowView("DateTo"))
-            ChkActive.Checked = VelratoPayrollService.ToLong(rowView("IsActive")) <> 0
+            ChkActive.Checked = SilaPayrollService.ToLong(rowView("IsActive")) <> 0
             TxtNote.Text = Convert.ToString(rowView("ComponentNote"))
             ' Cleared before applying defaults, so a stored amount or rate of zero is replaced by
             ' the type's default; nonzero stored values are kept.
@@ -298,13 +298,13 @@ Public Class FrmPayrollEmployeeComponent
     Private Function SelectedComponentTypeID() As Long
         Dim item As FendaTraedAssetComboItem = TryCast(CmbComponentType.SelectedItem, FendaTraedAssetComboItem)
         If item Is Nothing Then Return 0
-        Return VelratoPayrollService.ToLong(item.Value)
+        Return SilaPayrollService.ToLong(item.Value)
     End Function
 
     Private Sub SelectComponentType(componentTypeId As Long)
         For i As Integer = 0 To CmbComponentType.Properties.Items.Count - 1
             Dim item As FendaTraedAssetComboItem = TryCast(CmbComponentType.Properties.Items(i), FendaTraedAssetComboItem)
-            If Not item Is Nothing AndAlso VelratoPayrollService.ToLong(item.Value) = componentTypeId Then
+            If Not item Is Nothing AndAlso SilaPayrollService.ToLong(item.Value) = componentTypeId Then
                 CmbComponentType.SelectedIndex = i
                 Exit Sub
             End If
@@ -315,11 +315,11 @@ Public Class FrmPayrollEmployeeComponent
         If _componentTypes Is Nothing Then Return Nothing
         Dim item As FendaTraedAssetComboItem = TryCast(CmbComponentType.SelectedItem, FendaTraedAssetComboItem)
         If item Is Nothing Then Return Nothing
-        Dim typeId As Long = VelratoPayrollService.ToLong(item.Value)
+        Dim typeId As Long = SilaPayrollService.ToLong(item.Value)
         ' A type id of 0 is treated as no selection.
         If typeId = 0 Then Return Nothing
         For Each row As DataRow In _componentTypes.Rows
-            If VelratoPayrollService.ToLong(row("PayrollComponentTypeID")) = typeId Then Return row
+            If SilaPayrollService.ToLong(row("PayrollComponentTypeID")) = typeId Then Return row
         Next
         Return Nothing
     End Function
@@ -341,17 +341,17 @@ Public Class FrmPayrollEmployeeComponent
         Dim row As DataRow = SelectedComponentTypeRow()
         If row Is Nothing Then Exit Sub
         Dim calcMethod As String = Convert.ToString(row("CalcMethod")).Trim().ToLowerInvariant()
-        Dim defaultAmount As Decimal = VelratoPayrollService.ToDecimalSafe(row("DefaultAmount"))
-        Dim defaultRate As Decimal = VelratoPayrollService.ToDecimalSafe(row("DefaultRate"))
+        Dim defaultAmount As Decimal = SilaPayrollService.ToDecimalSafe(row("DefaultAmount"))
+        Dim defaultRate As Decimal = SilaPayrollService.ToDecimalSafe(row("DefaultRate"))
         ' An empty CalcMethod is treated as fixed. For example, a DefaultAmount of 150 turns an
         ' amount of "0" into "150", while "200" is kept. A default of zero never overwrites
         ' anything.
         If calcMethod = "fixed" OrElse calcMethod = "" Then
             ' "0.###" keeps at most three decimals, so 12.34567 becomes "12.346".
-            If defaultAmount <> 0D AndAlso (Not onlyWhenZero OrElse VelratoPayrollService.ToDecimalSafe(TxtAmount.Text) = 0D) Then TxtAmount.Text = defaultAmount.ToString("0.###")
+            If defaultAmount <> 0D AndAlso (Not onlyWhenZero OrElse SilaPayrollService.ToDecimalSafe(TxtAmount.Text) = 0D) Then TxtAmount.Text = defaultAmount.ToString("0.###")
         ElseIf calcMethod = "rateofbase" OrElse calcMethod = "quantityrate" Then
             ' Rates keep up to six decimals, so 0.0125 survives as "0.0125".
-            If defaultRate <> 0D AndAlso (Not onlyWhenZero OrElse VelratoPayrollService.ToDecimalSafe(TxtRate.Text) = 0D) Then TxtRate.Text = defaultRate.ToString("0.######")
+            If defaultRate <> 0D AndAlso (Not onlyWhenZero OrElse SilaPayrollService.ToDecimalSafe(TxtRate.Text) = 0D) Then TxtRate.Text = defaultRate.ToString("0.######")
         End If
     End Sub
 
@@ -366,15 +366,15 @@ Public Class FrmPayrollEmployeeComponent
         Dim baseSalary As Decimal = 0D
         ' The base salary is queried only when an employee is chosen; otherwise the preview uses
         ' 0. This runs on every amount, rate, quantity or type change.
-        If _treeId <> 0 Then baseSalary = VelratoPayrollService.ToDecimalSafe(OBJ.GetValue("SELECT TOP(1) " & VelratoPayrollService.EffectivePayrollSalarySql("") & " AS BaseSalary FROM TblTree WHERE TreeID=" & _treeId, "BaseSalary"))
-        Dim calculated As Decimal = VelratoPayrollService.PayrollComponentCalculatedAmount(
+        If _treeId <> 0 Then baseSalary = SilaPayrollService.ToDecimalSafe(OBJ.GetValue("SELECT TOP(1) " & SilaPayrollService.EffectivePayrollSalarySql("") & " AS BaseSalary FROM TblTree WHERE TreeID=" & _treeId, "BaseSalary"))
+        Dim calculated As Decimal = SilaPayrollService.PayrollComponentCalculatedAmount(
             Convert.ToString(row("CalcMethod")),
             baseSalary,
-            VelratoPayrollService.ToDecimalSafe(TxtAmount.Text),
-            VelratoPayrollService.ToDecimalSafe(TxtRate.Text),
-            VelratoPayrollService.ToDecimalSafe(TxtQuantity.Text),
-            VelratoPayrollService.ToDecimalSafe(row("DefaultAmount")),
-            VelratoPayrollService.ToDecimalSafe(row("DefaultRate")),
+            SilaPayrollService.ToDecimalSafe(TxtAmount.Text),
+            SilaPayrollService.ToDecimalSafe(TxtRate.Text),
+            SilaPayrollService.ToDecimalSafe(TxtQuantity.Text),
+            SilaPayrollService.ToDecimalSafe(row("DefaultAmount")),
+            SilaPayrollService.ToDecimalSafe(row("DefaultRate")),
             If(row.Table.Columns.Contains("CalcBaseMode"), Convert.ToString(row("CalcBaseMode")), "BaseSalary"),
             0D,
             0D)
@@ -400,7 +400,7 @@ Public Class FrmPayrollEmployeeComponent
                 e.DisplayText = TranslatePayrollValue(e.Column.FieldName, Convert.ToString(e.Value))
             Case "IsActive"
                 ' Any nonzero IsActive value is shown as active.
-                e.DisplayText = If(VelratoPayrollService.ToLong(e.Value) <> 0, "نشط", "موقوف")
+                e.DisplayText = If(SilaPayrollService.ToLong(e.Value) <> 0, "نشط", "موقوف")
         End Select
     End Sub
 

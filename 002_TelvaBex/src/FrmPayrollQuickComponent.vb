@@ -24,7 +24,7 @@ Public Class FrmPayrollQuickComponent
         Get
             Dim row = SelectedComponentTypeRow()
             If row Is Nothing Then Return 0
-            Return VelratoPayrollService.ToLong(row("PayrollComponentTypeID"))
+            Return SilaPayrollService.ToLong(row("PayrollComponentTypeID"))
         End Get
     End Property
 
@@ -52,7 +52,7 @@ Public Class FrmPayrollQuickComponent
 
     Public ReadOnly Property ComponentAmount As Decimal
         Get
-            Return VelratoPayrollService.ToDecimalSafe(Amount.Text)
+            Return SilaPayrollService.ToDecimalSafe(Amount.Text)
         End Get
     End Property
 
@@ -83,12 +83,12 @@ Public Class FrmPayrollQuickComponent
     Public ReadOnly Property SelectedTreeID As Long
         Get
             ' A picked or typed account ID wins over the type's default account.
-            Dim treeID = VelratoPayrollService.ToLong(AccountTreeID.Text)
+            Dim treeID = SilaPayrollService.ToLong(AccountTreeID.Text)
             If treeID <> 0 Then Return treeID
 
             Dim row = SelectedComponentTypeRow()
             If row Is Nothing OrElse ComponentPostMode <> "Account" Then Return 0
-            Return If(ComponentDirection = "Deduction", VelratoPayrollService.ToLong(row("CreditTreeID")), VelratoPayrollService.ToLong(row("DebitTreeID")))
+            Return If(ComponentDirection = "Deduction", SilaPayrollService.ToLong(row("CreditTreeID")), SilaPayrollService.ToLong(row("DebitTreeID")))
         End Get
     End Property
 
@@ -102,7 +102,7 @@ Public Class FrmPayrollQuickComponent
             ' Posting to a separate account always requires an account, whatever the type row
             ' says.
             If ComponentPostMode = "Account" Then Return 1
-            Return CInt(VelratoPayrollService.ToLong(row("RequiresAccount")))
+            Return CInt(SilaPayrollService.ToLong(row("RequiresAccount")))
         End Get
     End Property
 
@@ -111,7 +111,7 @@ Public Class FrmPayrollQuickComponent
             Dim row = SelectedComponentTypeRow()
             ' With no type selected, the line is treated as affecting net pay.
             If row Is Nothing Then Return 1
-            Return CInt(VelratoPayrollService.ToLong(row("AffectsNet")))
+            Return CInt(SilaPayrollService.ToLong(row("AffectsNet")))
         End Get
     End Property
 
@@ -191,10 +191,10 @@ Public Class FrmPayrollQuickComponent
 
     Private Sub LoadComponentTypes()
         ComponentName.Properties.Items.Clear()
-        _componentTypes = VelratoPayrollService.PayrollManualComponentTypesTable(_direction)
+        _componentTypes = SilaPayrollService.PayrollManualComponentTypesTable(_direction)
         If _componentTypes IsNot Nothing Then
             For Each row As DataRow In _componentTypes.Rows
-                ComponentName.Properties.Items.Add(New FendaTraedAssetComboItem(VelratoPayrollService.ToLong(row("PayrollComponentTypeID")).ToString(), Convert.ToString(row("ComponentName"))))
+                ComponentName.Properties.Items.Add(New FendaTraedAssetComboItem(SilaPayrollService.ToLong(row("PayrollComponentTypeID")).ToString(), Convert.ToString(row("ComponentName"))))
             Next
         End If
 
@@ -211,12 +211,12 @@ Public Class FrmPayrollQuickComponent
         Dim selectedItem = TryCast(ComponentName.SelectedItem, FendaTraedAssetComboItem)
         If selectedItem Is Nothing Then Return Nothing
 
-        Dim typeID = VelratoPayrollService.ToLong(selectedItem.Value)
+        Dim typeID = SilaPayrollService.ToLong(selectedItem.Value)
         ' An item whose value parses to zero counts as no selection.
         If typeID = 0 Then Return Nothing
 
         For Each row As DataRow In _componentTypes.Rows
-            If VelratoPayrollService.ToLong(row("PayrollComponentTypeID")) = typeID Then
+            If SilaPayrollService.ToLong(row("PayrollComponentTypeID")) = typeID Then
                 Return row
             End If
         Next
@@ -242,7 +242,7 @@ Public Class FrmPayrollQuickComponent
 
             ' This reads ComponentDirection after _direction was updated above. Deductions take
             ' the type's credit account and earnings take its debit account.
-            Dim treeID = If(ComponentDirection = "Deduction", VelratoPayrollService.ToLong(row("CreditTreeID")), VelratoPayrollService.ToLong(row("DebitTreeID")))
+            Dim treeID = If(ComponentDirection = "Deduction", SilaPayrollService.ToLong(row("CreditTreeID")), SilaPayrollService.ToLong(row("DebitTreeID")))
             If treeID <> 0 Then
                 AccountTreeID.Text = treeID.ToString()
                 If AccountName.Text.Trim() = "" Then AccountName.Text = "حساب معرف في نوع البند"
@@ -262,14 +262,14 @@ Public Class FrmPayrollQuickComponent
         Dim calcMethod = Convert.ToString(row("CalcMethod")).Trim().ToLowerInvariant()
         ' The CalcBaseMode column is optional. Without it, the base defaults to BaseSalary.
         Dim baseMode = If(row.Table.Columns.Contains("CalcBaseMode"), Convert.ToString(row("CalcBaseMode")), "BaseSalary")
-        Dim defaultAmount = VelratoPayrollService.ToDecimalSafe(row("DefaultAmount"))
-        Dim defaultRate = VelratoPayrollService.ToDecimalSafe(row("DefaultRate"))
+        Dim defaultAmount = SilaPayrollService.ToDecimalSafe(row("DefaultAmount"))
+        Dim defaultRate = SilaPayrollService.ToDecimalSafe(row("DefaultRate"))
         Dim suggestedAmount As Decimal = 0D
 
         ' Only rate-of-base types compute a suggestion. Quantity-rate and all other methods
         ' suggest the flat DefaultAmount.
         If calcMethod = "rateofbase" Then
-            suggestedAmount = VelratoPayrollService.PayrollComponentCalculatedAmount(Convert.ToString(row("CalcMethod")), _baseSalary, 0D, 0D, 0D, defaultAmount, defaultRate, baseMode, _sourceSalary, _runningNet)
+            suggestedAmount = SilaPayrollService.PayrollComponentCalculatedAmount(Convert.ToString(row("CalcMethod")), _baseSalary, 0D, 0D, 0D, defaultAmount, defaultRate, baseMode, _sourceSalary, _runningNet)
         ElseIf calcMethod = "quantityrate" Then
             suggestedAmount = defaultAmount
         Else

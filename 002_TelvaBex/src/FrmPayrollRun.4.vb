@@ -147,7 +147,7 @@ Partial Public Class FrmPayrollRun
             Exit Sub
         End If
 
-        Dim treeId As Long = VelratoPayrollService.ToLong(FocusedValue(GridViewLines, "TreeID"))
+        Dim treeId As Long = SilaPayrollService.ToLong(FocusedValue(GridViewLines, "TreeID"))
         ' A focused row without a TreeID has no components to show, so the grid is emptied rather
         ' than left showing the previous employee.
         If treeId = 0 Then
@@ -156,7 +156,7 @@ Partial Public Class FrmPayrollRun
         End If
         Dim employeeName As String = Convert.ToString(FocusedValue(GridViewLines, "EmployeeName"))
 
-        Dim payrollLineId As Long = VelratoPayrollService.ToLong(FocusedValue(GridViewLines, "PayrollLineID"))
+        Dim payrollLineId As Long = SilaPayrollService.ToLong(FocusedValue(GridViewLines, "PayrollLineID"))
         Dim view As New DataView(_currentComponents)
         If payrollLineId <> 0 AndAlso _currentComponents.Columns.Contains("PayrollLineID") Then
             view.RowFilter = "PayrollLineID = " & payrollLineId & " OR (PayrollLineID = 0 AND TreeID = " & treeId & ")"
@@ -228,9 +228,9 @@ Partial Public Class FrmPayrollRun
         If row Is Nothing Then Exit Sub
         Select Case e.Column.FieldName
             Case "FinalNetSalary"
-                ApplyFinalNetAdjustment(row.Row, VelratoPayrollService.ToDecimalSafe(e.Value))
+                ApplyFinalNetAdjustment(row.Row, SilaPayrollService.ToDecimalSafe(e.Value))
             Case "ManualIncrease", "ManualDeduction"
-                VelratoPayrollService.RecalculateLine(row.Row)
+                SilaPayrollService.RecalculateLine(row.Row)
             ' Other columns leave here, so they neither mark the draft as changed nor refresh the
             ' summary.
             Case Else
@@ -294,8 +294,8 @@ Partial Public Class FrmPayrollRun
         For Each row As DataRow In table.Rows
             ' Draft lines carry FinalNetSalary and run rows carry TotalFinalNet. Whichever columns
             ' exist are added, so a table with both adds both per row.
-            If table.Columns.Contains("FinalNetSalary") Then total += VelratoPayrollService.ToDecimalSafe(row("FinalNetSalary"))
-            If table.Columns.Contains("TotalFinalNet") Then total += VelratoPayrollService.ToDecimalSafe(row("TotalFinalNet"))
+            If table.Columns.Contains("FinalNetSalary") Then total += SilaPayrollService.ToDecimalSafe(row("FinalNetSalary"))
+            If table.Columns.Contains("TotalFinalNet") Then total += SilaPayrollService.ToDecimalSafe(row("TotalFinalNet"))
             If table.Columns.Contains("ReviewStatus") AndAlso Convert.ToString(row("ReviewStatus")) = "Problem" Then
                 problems += 1
             End If
@@ -305,9 +305,9 @@ Partial Public Class FrmPayrollRun
             ' Problems come from two places: rows marked Problem and any per-row ProblemCount. A
             ' run row with ProblemCount 3 adds 3.
             If table.Columns.Contains("ProblemCount") Then
-                problems += Convert.ToInt32(VelratoPayrollService.ToDecimalSafe(row("ProblemCount")))
+                problems += Convert.ToInt32(SilaPayrollService.ToDecimalSafe(row("ProblemCount")))
             End If
-            If table.Columns.Contains("BioTimeNetSalary") AndAlso VelratoPayrollService.ToDecimalSafe(row("BioTimeNetSalary")) <> 0D Then
+            If table.Columns.Contains("BioTimeNetSalary") AndAlso SilaPayrollService.ToDecimalSafe(row("BioTimeNetSalary")) <> 0D Then
                 bioTimeCount += 1
             End If
         Next
@@ -343,7 +343,7 @@ Partial Public Class FrmPayrollRun
                 ' Counts one employee per BT_NET row. If the table has no ComponentCode column,
                 ' any BioTime row counts. Rows with TreeID 0 and repeat employees are skipped.
                 If Not _currentComponents.Columns.Contains("ComponentCode") OrElse String.Equals(Convert.ToString(row("ComponentCode")), "BT_NET", StringComparison.OrdinalIgnoreCase) Then
-                    Dim treeId As Long = VelratoPayrollService.ToLong(row("TreeID"))
+                    Dim treeId As Long = SilaPayrollService.ToLong(row("TreeID"))
                     If treeId <> 0 AndAlso Not countedEmployees.Contains(treeId) Then countedEmployees.Add(treeId)
                 End If
             End If
@@ -373,7 +373,7 @@ Partial Public Class FrmPayrollRun
     Private Function SelectedPayrollRunID() As Long
         ' The focused row's run wins. The run shown in the lines view is the fallback when the
         ' focused row has no PayrollRunID.
-        Dim runId As Long = VelratoPayrollService.ToLong(FocusedValue(GridViewLines, "PayrollRunID"))
+        Dim runId As Long = SilaPayrollService.ToLong(FocusedValue(GridViewLines, "PayrollRunID"))
         If runId <> 0 Then Return runId
         If _currentRunId <> 0 Then Return _currentRunId
         Return 0
@@ -385,9 +385,9 @@ Partial Public Class FrmPayrollRun
 
     Private Function FocusedQaidContext() As PayrollQaidContext
         Dim context As PayrollQaidContext = New PayrollQaidContext()
-        context.QaidID = VelratoPayrollService.ToLong(FocusedValue(GridViewLines, "QaidID"))
-        context.DocumentType = VelratoPayrollService.ToLong(FocusedValue(GridViewLines, "QaidDocumentType"))
-        context.DocumentID = VelratoPayrollService.ToLong(FocusedValue(GridViewLines, "QaidDocumentID"))
+        context.QaidID = SilaPayrollService.ToLong(FocusedValue(GridViewLines, "QaidID"))
+        context.DocumentType = SilaPayrollService.ToLong(FocusedValue(GridViewLines, "QaidDocumentType"))
+        context.DocumentID = SilaPayrollService.ToLong(FocusedValue(GridViewLines, "QaidDocumentID"))
         ' The focused line's journal entry comes first. The run record is read only when the line
         ' has none.
         If context.QaidID <> 0 Then
@@ -397,11 +397,11 @@ Partial Public Class FrmPayrollRun
 
         Dim runId As Long = SelectedPayrollRunID()
         If runId = 0 Then Return context
-        Dim row As DataRow = VelratoPayrollService.PayrollRunRow(runId)
+        Dim row As DataRow = SilaPayrollService.PayrollRunRow(runId)
         If row Is Nothing Then Return context
-        If row.Table.Columns.Contains("QaidID") Then context.QaidID = VelratoPayrollService.ToLong(row("QaidID"))
-        If row.Table.Columns.Contains("QaidDocumentType") Then context.DocumentType = VelratoPayrollService.ToLong(row("QaidDocumentType"))
-        If row.Table.Columns.Contains("QaidDocumentID") Then context.DocumentID = VelratoPayrollService.ToLong(row("QaidDocumentID"))
+        If row.Table.Columns.Contains("QaidID") Then context.QaidID = SilaPayrollService.ToLong(row("QaidID"))
+        If row.Table.Columns.Contains("QaidDocumentType") Then context.DocumentType = SilaPayrollService.ToLong(row("QaidDocumentType"))
+        If row.Table.Columns.Contains("QaidDocumentID") Then context.DocumentID = SilaPayrollService.ToLong(row("QaidDocumentID"))
         If context.QaidID <> 0 Then FillQaidContextFromQaidNo(context)
         Return context
     End Function
@@ -415,8 +415,8 @@ Partial Public Class FrmPayrollRun
                             "FROM TblQaidNo WHERE QaidID=" & context.QaidID & " AND ISNULL(Del,0)<>1"
         Dim table As DataTable = TelvaBexModule.OBJ.GetDataTable(sql)
         If table Is Nothing OrElse table.Rows.Count = 0 Then Exit Sub
-        context.DocumentType = VelratoPayrollService.ToLong(table.Rows(0)("DocumentType"))
-        context.DocumentID = VelratoPayrollService.ToLong(table.Rows(0)("DocumentID"))
+        context.DocumentType = SilaPayrollService.ToLong(table.Rows(0)("DocumentType"))
+        context.DocumentID = SilaPayrollService.ToLong(table.Rows(0)("DocumentID"))
     End Sub
 
     Private Sub DeleteSelectedRun()
@@ -448,7 +448,7 @@ Partial Public Class FrmPayrollRun
         message &= Environment.NewLine & "هل تريد الاستمرار؟"
         If XtraMessageBox.Show(message, "حذف كشف المرتبات", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.No Then Exit Sub
 
-        Dim errText As String = VelratoPayrollService.DeletePayrollRun(runId)
+        Dim errText As String = SilaPayrollService.DeletePayrollRun(runId)
         ' Any non-blank text counts as failure. The message asks the user to reload the list
         ' because the delete may or may not have taken effect.
         If errText.Trim() <> "" Then

@@ -57,7 +57,7 @@ Partial Public Class FrmQaidMaly
                 }
                 ' Each failed write exits at once. Later lines, the order link and the history are
                 ' reached only when every earlier step succeeded.
-                ERR = OBJ.AddFieldRow("TblQaid", VelratoDataAccess.WithNumericDimensionFields(Currma, QaidFragment))
+                ERR = OBJ.AddFieldRow("TblQaid", SilaDataAccess.WithNumericDimensionFields(Currma, QaidFragment))
                 If ERR <> "" Then
                     FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), "FrmQaidMaly.GarmetraAmalQaid", Me, ERR)
                     Exit Sub
@@ -79,7 +79,7 @@ Partial Public Class FrmQaidMaly
                     {"CurrSarf", OBJ.ToDec(CurrSarf.Text)},
                     {"Del", OBJ.ToDec(Del.Text)}
                 }
-                ERR = OBJ.AddFieldRow("TblQaid", VelratoDataAccess.WithNumericDimensionFields(Currda, QaidFragment))
+                ERR = OBJ.AddFieldRow("TblQaid", SilaDataAccess.WithNumericDimensionFields(Currda, QaidFragment))
                 If ERR <> "" Then
                     FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), "FrmQaidMaly.GarmetraAmalQaid", Me, ERR)
                     Exit Sub
@@ -141,7 +141,7 @@ Partial Public Class FrmQaidMaly
                     {"CurrSarf", OBJ.ToDec(CurrSarf.Text)},
                     {"Del", OBJ.ToDec(Del.Text)}
                 }
-                ERR = OBJ.AddFieldRow("TblQaid", VelratoDataAccess.WithNumericDimensionFields(Currma, QaidFragment))
+                ERR = OBJ.AddFieldRow("TblQaid", SilaDataAccess.WithNumericDimensionFields(Currma, QaidFragment))
                 If ERR <> "" Then
                     FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), "FrmQaidMaly.GarmetraAmalQaid", Me, ERR)
                     Exit Sub
@@ -166,7 +166,7 @@ Partial Public Class FrmQaidMaly
                     {"CurrSarf", OBJ.ToDec(CurrSarf.Text)},
                     {"Del", OBJ.ToDec(Del.Text)}
                 }
-                ERR = OBJ.AddFieldRow("TblQaid", VelratoDataAccess.WithNumericDimensionFields(Currda, QaidFragment))
+                ERR = OBJ.AddFieldRow("TblQaid", SilaDataAccess.WithNumericDimensionFields(Currda, QaidFragment))
                 If ERR <> "" Then
                     FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), "FrmQaidMaly.GarmetraAmalQaid", Me, ERR)
                     Exit Sub
@@ -240,7 +240,7 @@ Partial Public Class FrmQaidMaly
                     {"CurrSarf", OBJ.ToDec(CurrSarf.Text)},
                     {"Del", OBJ.ToDec(Del.Text)}
                 }
-                ERR = OBJ.AddFieldRow("TblQaid", VelratoDataAccess.WithNumericDimensionFields(Currma, QaidFragment))
+                ERR = OBJ.AddFieldRow("TblQaid", SilaDataAccess.WithNumericDimensionFields(Currma, QaidFragment))
                 If ERR <> "" Then
                     FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), "FrmQaidMaly.GarmetraAmalQaid", Me, ERR)
                     Exit Sub
@@ -274,7 +274,7 @@ Partial Public Class FrmQaidMaly
                     ' ERR is empty on entry because the Currma insert just succeeded. &= collects
                     ' every row's error, and the loop carries on past a failed row so all are
                     ' reported together below.
-                    ERR &= OBJ.AddFieldRow("TblQaid", VelratoDataAccess.WithNumericDimensionFields(Currda, QaidFragment))
+                    ERR &= OBJ.AddFieldRow("TblQaid", SilaDataAccess.WithNumericDimensionFields(Currda, QaidFragment))
                 Next
                 If ERR.Trim <> "" Then
                     FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), "FrmQaidMaly.GarmetraAmalQaid", Me, ERR)

@@ -173,7 +173,7 @@ Partial Public Class FrmQaidMaly
                 ' ShiftID label.
                 Using shiftLabel As New LabelControl()
                     shiftLabel.Text = ShiftID.Text
-                    If Not VelratoShiftService.PrepareFinancialShift(Me, shiftLabel) Then
+                    If Not SilaShiftService.PrepareFinancialShift(Me, shiftLabel) Then
                         Return True
                     End If
                     request.ShiftID = CLng(OBJ.ToDec(shiftLabel.Text, Nothing))

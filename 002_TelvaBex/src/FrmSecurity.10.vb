@@ -218,7 +218,7 @@ Partial Public Class FrmSecurity
 
     Private Sub SetAllPermissionRowsV2(ByVal allowed As Boolean)
         ' The command is captured before any flag or row changes. A revoke clears it to Nothing.
-        PermissionV2FullGrantCommand = If(allowed, VelratoPermissionPriorPolicyStore.CaptureNativeFullGrantCommand(PermissionNativeRoleStamp, PermissionV2ProfileVersions), Nothing)
+        PermissionV2FullGrantCommand = If(allowed, SilaPermissionPriorPolicyStore.CaptureNativeFullGrantCommand(PermissionNativeRoleStamp, PermissionV2ProfileVersions), Nothing)
         PermissionV2GrantUnavailableCatalogKeys = allowed
         PermissionV2FullScopeReviewPending = allowed
         ' A revoke clears both flags, so the unavailable-key summary and the scope review

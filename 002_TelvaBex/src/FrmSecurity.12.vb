@@ -71,7 +71,7 @@ Partial Public Class FrmSecurity
                                                CollectManagedPermissionV2Resources(), CLng(OBJ.ToDec(User)),
                                                reviewedResources, PermissionV2ProfileVersions,
                                                nativeStamp, keyOnlyChanges, PermissionV2KeyOnlyEditStates)
-        VelratoPermissionPriorPolicyStore.CommitRoleCurrentIntent(connection, transaction,
+        SilaPermissionPriorPolicyStore.CommitRoleCurrentIntent(connection, transaction,
             groupNoValue, nativeStamp, grants, managedKeys, reviewedResources,
             PermissionV2ProfileVersions, versions, currentIntentContext,
             PermissionV2FullScopeReviewPending)

@@ -13,7 +13,7 @@ Partial Class FrmSecurity
         ' group-sheet draft counts.
         SaveStatus.ExternalUnsavedChanges = Function() (PermissionWorkbenchReady AndAlso PermissionWorkbenchBaseline IsNot Nothing AndAlso PermissionWorkbenchSignature() <> PermissionWorkbenchBaseline) OrElse (Not PermissionWorkbenchReady AndAlso GroupSheetDraftDirty())
         ApplyResponsiveSecurityWindowBounds()
-        VelratoShiftService.EnsureShiftSchema()
+        SilaShiftService.EnsureShiftSchema()
         Dim connectionString As String = TelvaBexModule.OBJ.SQLconn.ConnectionString
         Dim schemaError As String = ""
         ' The gate runs the schema check once per key and connection string. A later load that

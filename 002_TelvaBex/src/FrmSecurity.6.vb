@@ -336,17 +336,17 @@ Partial Public Class FrmSecurity
                 Dim ImmediateIntentWrite As SilaPermissionCurrentIntentWriteContext = Nothing
                 ' The intent write is prepared on the open connection before the transaction
                 ' starts. It is bound inside the transaction after the company lock is taken.
-                If PermissionTreeV2Mode AndAlso isUpdate Then ImmediateIntentWrite = VelratoPermissionPriorPolicyStore.PrepareRoleCurrentIntentWrite(Connection, CommittedEditStamp, PermissionV2ProfileVersions, PermissionV2FullGrantCommand, PermissionV2FullScopeReviewPending, ReviewedResources)
+                If PermissionTreeV2Mode AndAlso isUpdate Then ImmediateIntentWrite = SilaPermissionPriorPolicyStore.PrepareRoleCurrentIntentWrite(Connection, CommittedEditStamp, PermissionV2ProfileVersions, PermissionV2FullGrantCommand, PermissionV2FullScopeReviewPending, ReviewedResources)
                 Using Transaction As SqlTransaction = Connection.BeginTransaction(IsolationLevel.Serializable)
                     Try
                         ' The company lock is taken first, so every following read and write in
                         ' this serializable transaction sees one consistent state.
-                        VelratoPermissionPriorPolicyStore.LockCompanyForWrite(Connection, Transaction)
-                        VelratoPermissionPriorPolicyStore.BindRoleCurrentIntentWrite(Connection, Transaction, ImmediateIntentWrite)
+                        SilaPermissionPriorPolicyStore.LockCompanyForWrite(Connection, Transaction)
+                        SilaPermissionPriorPolicyStore.BindRoleCurrentIntentWrite(Connection, Transaction, ImmediateIntentWrite)
                         If isUpdate Then
                             ' The stamp check runs before any write. A group changed elsewhere
                             ' since it was loaded fails here with nothing yet modified.
-                            VelratoPermissionPriorPolicyStore.AssertRoleEditStamp(Connection, Transaction, CLng(Obj.ToDec(GroupNo.Text, Nothing)), CommittedEditStamp)
+                            SilaPermissionPriorPolicyStore.AssertRoleEditStamp(Connection, Transaction, CLng(Obj.ToDec(GroupNo.Text, Nothing)), CommittedEditStamp)
                             PrepareGroupSheetSave(Connection, Transaction, CLng(Obj.ToDec(GroupNo.Text, Nothing)))
                             If PermissionTreeV2Mode Then SilaPermissionV2Repository.CaptureLegacyCompatibility(Connection, Transaction, CLng(Obj.ToDec(GroupNo.Text, Nothing)), CollectManagedPermissionV2Resources(), ReviewedResources, CommittedEditStamp)
                             ExecuteSecurityUpdate(Connection, Transaction, Values)
@@ -358,7 +358,7 @@ Partial Public Class FrmSecurity
                             ' the transaction.
                             If NewGroupNo <= 0 Then Throw New InvalidOperationException("تعذر إنشاء رقم المجموعة.")
                             savedGroupNo = NewGroupNo
-                            Dim NewRoleIntent As HashSet(Of String) = If(PermissionTreeV2Mode, CollectPermissionV2Grants(), VelratoPermissionPriorPolicyStore.LegacyRoleIntent(Connection, Transaction, savedGroupNo))
+                            Dim NewRoleIntent As HashSet(Of String) = If(PermissionTreeV2Mode, CollectPermissionV2Grants(), SilaPermissionPriorPolicyStore.LegacyRoleIntent(Connection, Transaction, savedGroupNo))
                             ' The new role's intent includes the unavailable catalog keys only
                             ' when the grant flag is set.
                             If PermissionTreeV2Mode AndAlso PermissionV2GrantUnavailableCatalogKeys Then NewRoleIntent.UnionWith(PermissionV2UnavailableCatalogKeys())
@@ -369,8 +369,8 @@ Partial Public Class FrmSecurity
                         ' The witness is captured right after the role save. It is compared again
                         ' just before commit, so any change that later steps in this transaction
                         ' make to role-managed state aborts the whole save.
-                        Dim LateRoleWriteWitness As String = VelratoPermissionPriorPolicyStore.RoleManagedWriteWitness(Connection, Transaction, savedGroupNo)
-                        If Not PermissionTreeV2Mode AndAlso isUpdate Then SilaPermissionV2Repository.SaveRole(Connection, Transaction, savedGroupNo, VelratoPermissionPriorPolicyStore.LegacyRoleIntent(Connection, Transaction, savedGroupNo), Nothing, CLng(Obj.ToDec(User, Nothing)), CommittedEditStamp)
+                        Dim LateRoleWriteWitness As String = SilaPermissionPriorPolicyStore.RoleManagedWriteWitness(Connection, Transaction, savedGroupNo)
+                        If Not PermissionTreeV2Mode AndAlso isUpdate Then SilaPermissionV2Repository.SaveRole(Connection, Transaction, savedGroupNo, SilaPermissionPriorPolicyStore.LegacyRoleIntent(Connection, Transaction, savedGroupNo), Nothing, CLng(Obj.ToDec(User, Nothing)), CommittedEditStamp)
                         If PermissionGroupPinsReady Then SilaWorkspaceGroupShortcutService.Save(Connection, Transaction, savedGroupNo, PermissionGroupPins.Values)
                         If PermissionHomeSectionsReady Then SilaWorkspaceGroupHomeSectionService.Save(Connection, Transaction, savedGroupNo, Math.Max(0L, VelratoWorkspaceAuthorizationService.CurrentUserNumber()), CollectHomeSectionStates())
                         SaveGroupSheets(Connection, Transaction, savedGroupNo)
@@ -378,14 +378,14 @@ Partial Public Class FrmSecurity
                         ' The stamp is re-read after all writes in the same transaction. The next
                         ' update then asserts against the post-save state rather than the stamp
                         ' loaded at open.
-                        CommittedEditStamp = VelratoPermissionPriorPolicyStore.ReadRoleEditStamp(Connection, Transaction, savedGroupNo)
+                        CommittedEditStamp = SilaPermissionPriorPolicyStore.ReadRoleEditStamp(Connection, Transaction, savedGroupNo)
                         VerifySavedGroupSheets(Connection, Transaction, savedGroupNo)
                         If PermissionTreeV2Mode Then
                             ' A mismatch with the earlier witness throws a PERMISSION_PRIOR_ code,
                             ' which rolls everything back and is reported through
                             ' SaveSecurityGroupPriorCode.
-                            If LateRoleWriteWitness <> VelratoPermissionPriorPolicyStore.RoleManagedWriteWitness(Connection, Transaction, savedGroupNo) Then Throw New InvalidOperationException("PERMISSION_PRIOR_LATE_ROLE_WRITE_CHANGED")
-                            VelratoPermissionPriorPolicyStore.VerifyRoleKeyOnlyChanges(Connection, Transaction, savedGroupNo, KeyOnlyChanges, CommittedEditStamp)
+                            If LateRoleWriteWitness <> SilaPermissionPriorPolicyStore.RoleManagedWriteWitness(Connection, Transaction, savedGroupNo) Then Throw New InvalidOperationException("PERMISSION_PRIOR_LATE_ROLE_WRITE_CHANGED")
+                            SilaPermissionPriorPolicyStore.VerifyRoleKeyOnlyChanges(Connection, Transaction, savedGroupNo, KeyOnlyChanges, CommittedEditStamp)
                             SavedKeyOnlyStates = SilaPermissionV2Repository.ReadRoleKeyOnlyEditStates(Connection, Transaction, savedGroupNo)
                             For Each envelopeMembership As KeyValuePair(Of String, Boolean) In KeyOnlyChanges
                                 ' Each key-only change must read back with the same Allowed value.

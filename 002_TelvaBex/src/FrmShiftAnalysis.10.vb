@@ -217,7 +217,7 @@ WHERE ISNULL(i.Del,0)<>1
             Dim ShiftID = OBJ.ToDec(SelectedShiftID)
             If ShiftID = 0 Then Return Dt
 
-            Dim ShiftInfo = VelratoShiftService.GetShiftAccountCloseRows(ShiftID)
+            Dim ShiftInfo = SilaShiftService.GetShiftAccountCloseRows(ShiftID)
             Dim TreeIDs As New List(Of String)
             Dim OpeningBalances As New Dictionary(Of Long, Decimal)
             Dim TreeNames As New Dictionary(Of Long, String)
@@ -232,8 +232,8 @@ WHERE ISNULL(i.Del,0)<>1
 
                 TreeIDs.Add(TreeID.ToString)
                 OpeningBalances(TreeID) = OBJ.ToDec(AccountRow("OpeningBalance"))
-                TreeNames(TreeID) = VelratoShiftService.SqlText(Convert.ToString(AccountRow("TreeName")))
-                UserNames(TreeID) = VelratoShiftService.SqlText(If(ShiftInfo.Columns.Contains("UserName"), Convert.ToString(AccountRow("UserName")), ""))
+                TreeNames(TreeID) = SilaShiftService.SqlText(Convert.ToString(AccountRow("TreeName")))
+                UserNames(TreeID) = SilaShiftService.SqlText(If(ShiftInfo.Columns.Contains("UserName"), Convert.ToString(AccountRow("UserName")), ""))
             Next
 
             If TreeIDs.Count = 0 Then Return Dt

@@ -277,7 +277,7 @@ Partial Public Class FrmShiftAnalysis
         AddHospitalGroupSection(table, "حسب شركة التأمين", "الشركة", rows, Function(r) If(CellText(r, "ComName") = "", "خاص / بدون تأمين", CellText(r, "ComName")), False)
 
         ' Account rows are read for SelectedShiftID alone, not for every id in ActiveShiftIDs.
-        Dim accountsTable As DataTable = VelratoShiftService.GetShiftAccountCloseRows(SelectedShiftID)
+        Dim accountsTable As DataTable = SilaShiftService.GetShiftAccountCloseRows(SelectedShiftID)
         If accountsTable IsNot Nothing AndAlso accountsTable.Rows.Count > 0 Then
             Dim cashTitle As String = "الحسابات النقدية"
             ' Each data row below must supply the same eight cells in this header's order.

@@ -29,7 +29,7 @@ Partial Public Class FrmShiftAnalysis
     Private Sub BtnUnlock_Click(sender As Object, e As EventArgs)
         ' Permission is checked before the selector is touched, so a user without it gets no
         ' reload and no prompt.
-        If Not VelratoShiftService.CanCurrentUserUnlockShift(True) Then Return
+        If Not SilaShiftService.CanCurrentUserUnlockShift(True) Then Return
         If ShiftSelectorNeedsReload Then PopulateShiftSelector()
         If Not ResolveShiftSelection() Then Return
 
@@ -54,7 +54,7 @@ Partial Public Class FrmShiftAnalysis
         Dim resultMessage As String = ""
         ' The service fills resultMessage. On failure it is shown as the warning text. On success,
         ' a non-blank message replaces the default confirmation.
-        If Not VelratoShiftService.ReopenShift(shiftIDToUnlock, resultMessage) Then
+        If Not SilaShiftService.ReopenShift(shiftIDToUnlock, resultMessage) Then
             XtraMessageBox.Show(resultMessage, "إلغاء قفل وردية", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return
         End If
@@ -118,7 +118,7 @@ Partial Public Class FrmShiftAnalysis
         Dim totals = BuildShiftCloseTotalsData()
         ' A ShiftStatus of 0 is treated as open, here and in ActiveScopeHasOpenShift.
         Dim isOpen = OBJ.ToDec(CurrentShiftRow("ShiftStatus")) = 0
-        Dim shiftAccountRows = VelratoShiftService.GetShiftAccountCloseRows(SelectedShiftID)
+        Dim shiftAccountRows = SilaShiftService.GetShiftAccountCloseRows(SelectedShiftID)
         Dim currentKhazenaCount As Integer = 0
         Dim currentBankCount As Integer = 0
         Dim currentKhazenaDisplay As String = Convert.ToString(CurrentShiftRow("KhazenaName"))

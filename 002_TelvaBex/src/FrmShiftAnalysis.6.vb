@@ -18,7 +18,7 @@ Partial Public Class FrmShiftAnalysis
         ' to ShiftCloseTotals must be added to both this loop and the single-shift copy below.
         If IsMultiShiftScope() Then
             For Each tmpShiftID As Long In ActiveShiftIDs
-                Dim tmpTotals As SilaShiftCashTotals = VelratoShiftService.GetShiftCloseTotals(tmpShiftID)
+                Dim tmpTotals As SilaShiftCashTotals = SilaShiftService.GetShiftCloseTotals(tmpShiftID)
                 Target.OpeningCash += tmpTotals.OpeningCash
                 Target.OpeningBank += tmpTotals.OpeningBank
                 Target.OperatingDebit += tmpTotals.OperatingDebit
@@ -62,7 +62,7 @@ Partial Public Class FrmShiftAnalysis
             Return Target
         End If
 
-        Dim Totals As SilaShiftCashTotals = VelratoShiftService.GetShiftCloseTotals(SelectedShiftID)
+        Dim Totals As SilaShiftCashTotals = SilaShiftService.GetShiftCloseTotals(SelectedShiftID)
         Target.OpeningCash = Totals.OpeningCash
         Target.OpeningBank = Totals.OpeningBank
         Target.OperatingDebit = Totals.OperatingDebit
@@ -111,7 +111,7 @@ Partial Public Class FrmShiftAnalysis
         ' Any failure when reading the card account gives 0, so callers cannot tell an error apart
         ' from a shift with no card account.
         Try
-            Return VelratoShiftService.GetShiftCardKhazenaID(SelectedShiftID)
+            Return SilaShiftService.GetShiftCardKhazenaID(SelectedShiftID)
         Catch
             Return 0
         End Try

@@ -30,12 +30,12 @@ Public Class FrmShiftClose
     Private Sub FrmShiftClose_Load(sender As Object, e As EventArgs)
         ' The schema and permission checks run before any shift data is read, and each failure
         ' closes the form.
-        If Not VelratoShiftService.EnsureShiftSchemaReady() Then
+        If Not SilaShiftService.EnsureShiftSchemaReady() Then
             Me.Close()
             Return
         End If
 
-        If Not VelratoShiftService.CanCurrentUserCloseShift(True) Then
+        If Not SilaShiftService.CanCurrentUserCloseShift(True) Then
             Me.Close()
             Return
         End If
@@ -43,14 +43,14 @@ Public Class FrmShiftClose
         CurrentShiftID = CLng(OBJ.ToDec(Me.SelectedShiftID))
         ' When no shift ID was passed in, the open shift from VelratoShiftService.GetOpenShiftID
         ' is used.
-        If CurrentShiftID = 0 Then CurrentShiftID = VelratoShiftService.GetOpenShiftID(-1)
+        If CurrentShiftID = 0 Then CurrentShiftID = SilaShiftService.GetOpenShiftID(-1)
         If CurrentShiftID = 0 Then
             XtraMessageBox.Show("اختر وردية مفتوحة للإقفال", "إقفال وردية", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Me.Close()
             Return
         End If
 
-        Dim row As DataRow = VelratoShiftService.GetShiftRow(CurrentShiftID)
+        Dim row As DataRow = SilaShiftService.GetShiftRow(CurrentShiftID)
         If row Is Nothing Then
             XtraMessageBox.Show("الوردية المحددة غير موجودة", "إقفال وردية", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Me.Close()
@@ -65,8 +65,8 @@ Public Class FrmShiftClose
             Return
         End If
 
-        Dim closeTotals As SilaShiftCashTotals = VelratoShiftService.GetShiftCloseTotals(CurrentShiftID)
-        AccountCloseRows = VelratoShiftService.GetShiftAccountCloseRows(CurrentShiftID)
+        Dim closeTotals As SilaShiftCashTotals = SilaShiftService.GetShiftCloseTotals(CurrentShiftID)
+        AccountCloseRows = SilaShiftService.GetShiftAccountCloseRows(CurrentShiftID)
         ' The grid builds its columns from the bound DataTable, so formatting must run after
         ' DataSource is set or it finds no columns.
         GridAccountClose.DataSource = AccountCloseRows
@@ -596,7 +596,7 @@ Public Class FrmShiftClose
         Try
             ' If the pending-documents check throws, the message is treated as empty and closing
             ' goes ahead without the confirmation prompt.
-            pendingDocumentsMessage = Await VelratoShiftService.BuildShiftPendingDocumentsMessageAsync(closingShiftID)
+            pendingDocumentsMessage = Await SilaShiftService.BuildShiftPendingDocumentsMessageAsync(closingShiftID)
         Catch ex As Exception
             Trace.WriteLine("Shift pending audit UI failed. ShiftID=" & closingShiftID.ToString() & "; " & ex.ToString())
             pendingDocumentsMessage = ""
@@ -612,7 +612,7 @@ Public Class FrmShiftClose
 
         SetCloseBusy(True, "جاري إقفال الوردية وحفظ التسويات...")
         Try
-            closeResult = Await VelratoShiftService.CloseShiftByAccountsAsync(CurrentShiftID, AccountCloseRows, BuildCloseNoteFromAccountRows(), 0, Nothing)
+            closeResult = Await SilaShiftService.CloseShiftByAccountsAsync(CurrentShiftID, AccountCloseRows, BuildCloseNoteFromAccountRows(), 0, Nothing)
         Catch ex As Exception
             Trace.WriteLine("Shift close UI failed. ShiftID=" & CurrentShiftID.ToString() & "; " & ex.ToString())
             ' An exception is turned into a Failure result so that all failures are reported

@@ -15,31 +15,31 @@ Public Class FrmShiftJoin
     End Sub
 
     Private Sub FrmShiftJoin_Load(sender As Object, e As EventArgs)
-        If Not VelratoShiftService.EnsureShiftSchemaReady() Then
+        If Not SilaShiftService.EnsureShiftSchemaReady() Then
             Me.Close()
             Exit Sub
         End If
 
         ' The form stays open for a user who cannot join only if the caller allows opening a new
         ' shift.
-        If Not VelratoShiftService.CanCurrentUserJoinShift(True) AndAlso Not AllowOpenNew Then
+        If Not SilaShiftService.CanCurrentUserJoinShift(True) AndAlso Not AllowOpenNew Then
             Me.Close()
             Exit Sub
         End If
 
-        BtnOpenNew.Visible = AllowOpenNew AndAlso VelratoShiftService.CanCurrentUserOpenShift(False)
+        BtnOpenNew.Visible = AllowOpenNew AndAlso SilaShiftService.CanCurrentUserOpenShift(False)
         LoadOpenShifts()
     End Sub
 
     Private Sub LoadOpenShifts()
-        Dim dt As DataTable = VelratoShiftService.GetAvailableOpenShiftsForJoin(-1)
+        Dim dt As DataTable = SilaShiftService.GetAvailableOpenShiftsForJoin(-1)
 
         ShiftList.DataSource = dt
         ShiftList.DisplayMember = "DisplayName"
         ShiftList.ValueMember = "ShiftID"
 
         ' A missing table counts as empty, so Join stays disabled.
-        BtnJoin.Enabled = (dt IsNot Nothing AndAlso dt.Rows.Count > 0 AndAlso VelratoShiftService.CanCurrentUserJoinShift(False))
+        BtnJoin.Enabled = (dt IsNot Nothing AndAlso dt.Rows.Count > 0 AndAlso SilaShiftService.CanCurrentUserJoinShift(False))
 
         If Not BtnJoin.Enabled AndAlso Not BtnOpenNew.Visible Then
             LblInfo.Text = "لا توجد ورديات مفتوحة متاحة للدخول."
@@ -73,7 +73,7 @@ Public Class FrmShiftJoin
         End If
 
         Dim errMsg As String = ""
-        If Not VelratoShiftService.JoinOpenShift(shiftID, errMsg) Then
+        If Not SilaShiftService.JoinOpenShift(shiftID, errMsg) Then
             XtraMessageBox.Show(errMsg, "الدخول في وردية", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             ' The list is reloaded after a failed join.
             LoadOpenShifts()
@@ -86,7 +86,7 @@ Public Class FrmShiftJoin
     End Sub
 
     Private Sub BtnOpenNew_Click(sender As Object, e As EventArgs)
-        If Not VelratoShiftService.CanCurrentUserOpenShift(True) Then Exit Sub
+        If Not SilaShiftService.CanCurrentUserOpenShift(True) Then Exit Sub
 
         Using frm As New FrmShiftOpen()
             frm.ShowDialog(Me)
@@ -94,7 +94,7 @@ Public Class FrmShiftJoin
 
         ' The open dialog's result is not checked; success is judged by whether an open shift ID
         ' is now found, and a nonzero ID closes this form with OK.
-        JoinedShiftID = VelratoShiftService.GetOpenShiftID(-1)
+        JoinedShiftID = SilaShiftService.GetOpenShiftID(-1)
         If JoinedShiftID <> 0 Then
             Me.DialogResult = DialogResult.OK
             Me.Close()

@@ -97,9 +97,9 @@ Friend NotInheritable Class VelratoReportScopedReader
                 ' The company lock, the generation and binding checks, and the query share one
                 ' serializable transaction, so the read sees the state that was checked.
                 Using tx As SqlTransaction = Conn.BeginTransaction(IsolationLevel.Serializable)
-                    VelratoPermissionPriorPolicyStore.LockCompanyForRead(Conn, tx)
-                    If VelratoPermissionPriorPolicyStore.CurrentNativeGenerationWithin(Conn, tx, ctx.Actor) <> ctx.Generation OrElse
-                       VelratoPermissionPriorPolicyStore.ReadSourceBinding(Conn, tx) <> ctx.SourceBinding Then _
+                    SilaPermissionPriorPolicyStore.LockCompanyForRead(Conn, tx)
+                    If SilaPermissionPriorPolicyStore.CurrentNativeGenerationWithin(Conn, tx, ctx.Actor) <> ctx.Generation OrElse
+                       SilaPermissionPriorPolicyStore.ReadSourceBinding(Conn, tx) <> ctx.SourceBinding Then _
                         Throw New UnauthorizedAccessException()
                     ' The check above guarantees a leading "SELECT " of 7 characters, which is
                     ' replaced by a TOP clause. One row over the cap is fetched so truncation can

@@ -156,9 +156,9 @@ Partial Public Class FrmVelratoSyncCenter
                 StatusLabel.Text = "اعتماد " & (position + 1).ToString() & " من " & ordered.Count.ToString() & "..."
 
                 'Each approval runs off the screen thread.
-                Dim outcome As VelratoWebRequests.VelratoWebBatchApproveResult = Await Task.Run(Function()
+                Dim outcome As SilaWebRequests.VelratoWebBatchApproveResult = Await Task.Run(Function()
                                                                                               If TestApproveRequest IsNot Nothing Then
-                                                                                                  Dim result As New VelratoWebRequests.VelratoWebBatchApproveResult()
+                                                                                                  Dim result As New SilaWebRequests.VelratoWebBatchApproveResult()
                                                                                                   result.Approved = TestApproveRequest(documentId)
                                                                                                   Return result
                                                                                               End If

@@ -123,7 +123,7 @@ Public NotInheritable Class MedicalPharmacyOrderService
             ' A pending invoice keeps its number and has its lines replaced. State "none" creates
             ' a new invoice. Approved, deleted and busy invoices have already returned.
             If state = "pending" Then
-                If Not VelratoInvoiceEntryService.ReplacePharmacyPendingLines(existingFatoraId, existingDocType, draft, err) Then
+                If Not SilaInvoiceEntryService.ReplacePharmacyPendingLines(existingFatoraId, existingDocType, draft, err) Then
                     out.Message = err
                     Return out
                 End If
@@ -131,7 +131,7 @@ Public NotInheritable Class MedicalPharmacyOrderService
                 out.DocumentType = existingDocType
                 out.Replaced = True
             Else
-                Dim saved = VelratoInvoiceEntryService.SavePharmacyPendingInvoice(draft, prescriptionId, err)
+                Dim saved = SilaInvoiceEntryService.SavePharmacyPendingInvoice(draft, prescriptionId, err)
                 If saved Is Nothing Then
                     out.Message = err
                     Return out

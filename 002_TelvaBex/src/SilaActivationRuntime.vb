@@ -2,29 +2,18 @@ Imports System.Data.SqlClient
 
 Partial Public Module SilaActivationRuntime
 
-    Private LicenseSession As SilaLicenseSession
 
-    Private ReadOnly RefreshLock As Object
 
     Private _isLocalLicenseInitialized As Boolean
 
-    ''' <summary>
-    ''' Fields from here hold the last accepted authority decision. A successful activation sets
-    ''' them to ACTIVE with stop scope NONE.
-    ''' </summary>
-    Private _localAuthorityDecision As String
 
-    Private _localAuthorityResultCode As String
 
-    Private _localAuthorityStopScope As String
 
     Private _localAuthorityDecisionUtc As Date?
 
-    Private _localLicenseSource As String
 
     Private _localMachineProtected As Boolean
 
-    Private _localDeviceBindingStatus As SilaDeviceBindingStatus
     Private Sub SaveModernLicenseStateCore(
         state As VelratoClientLicenseState,
         activationCode As String,

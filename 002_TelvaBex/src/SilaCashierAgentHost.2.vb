@@ -12,16 +12,10 @@ Partial NotInheritable Class SilaCashierAgentHost
     ''' <summary>
     ''' Cap on the summed decoded PDF bytes of one batch: 12582912 = 12 × 1024 × 1024, so 12 MiB.
     ''' </summary>
-    Private Const MaxBodyBytes As Long = 12582912L
     ''' <summary>
     ''' A batch with more items than this is refused with 413 before any item is decoded.
     ''' </summary>
     Private Const MaxBatchItems As Integer = 20
-    ''' <summary>
-    ''' Ids being printed right now. A second request arriving mid-print is answered "duplicate"
-    ''' rather than printing in parallel.
-    ''' </summary>
-    Private Shared ReadOnly _jobsInProgress As HashSet(Of String)
 
     ''' <summary>
     ''' Dates stay as plain strings and numbers parse as Decimal, so amounts and timestamps keep

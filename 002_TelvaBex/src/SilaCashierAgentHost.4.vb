@@ -11,11 +11,7 @@ Imports Newtonsoft.Json.Linq
 Partial Friend NotInheritable Class SilaCashierAgentHost
 
     Private Shared _snapshotText As String
-    Private Shared _snapshotVersion As String
-    Private Shared _lastOrigin As String
-    Private Shared ReadOnly _http As HttpClient
     Private Shared _lastSyncUtc As Date?
-    Private Shared _lastStatusFileUtc As Date
 
     Private Const MAX_REQUEST_ITEMS As Integer = 100
 

@@ -15,12 +15,6 @@ Partial Friend NotInheritable Class SilaCashierAgentHost
     Private Shared _listener As TcpListener
     Private Shared _serverThread As Threading.Thread
     Private Shared _serverStopping As Boolean
-    Private Shared ReadOnly _gate As Object
-    Private Shared ReadOnly _logGate As Object
-    Private Shared ReadOnly _queue As List(Of QueueItem)
-    Private Shared ReadOnly _printedJobs As Dictionary(Of String, Date)
-    Private Shared ReadOnly _connections As Threading.SemaphoreSlim
-    Private Shared ReadOnly Latin1 As Encoding
 
     ''' <summary>
     ''' This does no locking of its own, so callers must serialize access to _queue. Items are

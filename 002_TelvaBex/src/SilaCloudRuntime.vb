@@ -10,9 +10,6 @@ Partial Public NotInheritable Class SilaCloudRuntime
     Private Shared _loadFailure As Exception
     Private Shared _profileRequestVersion As Integer
     Private Shared _lastRefreshFailure As Exception
-    Private Shared ReadOnly Store As SilaCloudBindingStore
-    Private Shared _selected As String
-    Private Shared ReadOnly _profileAge As Stopwatch
 
     Public Shared Sub CompleteAdministration(ByVal result As SilaCloudAdministrationInfo)
         Dim pending = PendingAdministration()

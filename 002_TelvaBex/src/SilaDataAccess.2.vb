@@ -7,11 +7,6 @@ Partial Public Class SilaDataAccess
     Inherits PrivaFen.MainLibalary.EvnolorLibalary
 
     ' Caches generated UPDATE commands for the exceptional opaque-query legacy path.
-    Private ReadOnly LegacyUpdateCommandCache As Dictionary(Of String, SqlCommand)
-    ''' <summary>
-    ''' Every read and write of LegacyUpdateCommandCache happens under this lock.
-    ''' </summary>
-    Private ReadOnly LegacyUpdateCommandCacheGate As Object
 
     Public Function AddUserHistoryRow(documentType As Long, documentId As Long, movementType As String, eventDate As Date, eventTime As TimeSpan, dayName As String, movementDescription As String, userNumber As Long, computerName As String, versionNumber As String) As String
         Dim connectionString As String = SQLconn.ConnectionString

@@ -5,8 +5,6 @@ Imports PrivaFen.MainLibalary
 Partial Public Class SilaDataAccess
     Inherits EvnolorLibalary
 
-    Private ReadOnly LegacyInsertSchemaCache As Dictionary(Of String, DataTable)
-    Private ReadOnly LegacyInsertSchemaCacheGate As Object
 
     ''' <summary>
     ''' Removes and disposes under the same lock that guards the cache, so no other lookup can get a

@@ -4,7 +4,6 @@ Imports System.Text.RegularExpressions
 
 Partial Public NotInheritable Class SilaInvoiceEntryService
 
-    Private Shared ReadOnly CarStatusKinds As Integer()
 
     Private Class SilaInvoiceSheetInfo
 

@@ -34,6 +34,9 @@ WHERE h.ItemID=@item_id
   AND ISNULL(f.Del,0)<>1
   AND ISNULL(s.StopFatoraHaraka,0)<>1
   AND ISNULL(s.DocumentType,0) NOT IN (5,17,13,18)"
+    ''' <summary>
+    ''' Has no store filter, so it sums the item across every store.
+    ''' </summary>
     Private Const ItemTotalBalanceSql As String = "
 SELECT ISNULL(SUM(ISNULL(h.KmiaShra,0) - ISNULL(h.KmiaPay,0)),0)
 FROM dbo.TblFatoraHaraka h

@@ -4,8 +4,6 @@ Imports DevExpress.XtraEditors
 Partial Public NotInheritable Class SilaItemJardMemoService
 
     ' ─────────────────────────────── كاش وجود عمود ItemCode ───────────────────────
-    Private Shared ReadOnly ItemCodeColumnCache As Dictionary(Of String, Boolean)
-    Private Shared ReadOnly ItemCodeColumnLock As Object
 
     ''' <summary>
     ''' This is the first candidate name; later candidates are the same text plus a space and a
@@ -435,28 +433,6 @@ WHERE JardSessionID=@session_id AND ISNULL(Del,0)=1",
         Public UpdateItemCard As Boolean
         Public AutoFillMode As String
         Public RowNumber As Integer
-    End Class
-
-    Partial Private Class JardSessionHeader
-        Public Property SessionID As Long
-        Public Property SheetID As Long
-        Public Property SheetName As String
-        Public Property TblNoName As String
-        Public Property StoreID As Long
-        Public Property StoreName As String
-        Public Property TreeCostID As Long
-        Public Property TreeCostName As String
-        Public Property ShiftID As Long
-        Public Property SessionStatus As String
-        Public Property FatoraID As Long
-        Public Property DocumentNo As String
-        Public Property QaidID As Long
-        Public Property ApprovalMovementID As Long
-        Public Property ApprovalDate As Date
-        Public Property ApprovalTime As TimeSpan
-        Public Property StopFatoraQaid As Long
-        Public Property SheetAdjustmentAccountID As Long
-        Public Property SkipSetItemOrHesabMelsavel As Long
     End Class
 
 End Class

@@ -121,13 +121,17 @@ Partial Public NotInheritable Class SilaOfflineDeskController
     ''' {0} is the new number and {1} the number it replaces, in that order.
     ''' </summary>
     Public Const EditSavedFormat As String = "حُفظ التعديل برقم {0} بدل {1}."
+    ''' <summary>تنبيه الفتح: المستند المُرسل يُعدَّل من البرنامج الكامل بعد وصوله.</summary>
     Public Const EditSentLine As String = "أُرسل المستند. يُعدَّل من سيلا بعد وصوله."
     Public Const EditOriginalSentLine As String = "أُرسل المستند الأصلي قبل حفظ التعديل. عدّله من سيلا."
+    ''' <summary>تنبيه الفتح: المستند غير مسجّل باسم هذا المستخدم.</summary>
     Public Const EditNotMineLine As String = "لا يمكنك تعديل مستند سجّله مستخدم آخر."
+    ''' <summary>تنبيه الفتح: المستند ملغى لا يُعدَّل.</summary>
     Public Const EditVoidedLine As String = "هذا المستند ملغى، فلا يُعدَّل."
     Public Const EditCardUsedLine As String = "هذه البطاقة مذكورة في مستندات سُجّلت بعدها، فلا تُعدَّل هنا. عدّلها من سيلا بعد وصولها."
     Public Const EditItemGoneLine As String = "صنف من المستند لم يعد في بيانات هذا الجهاز، فحُذف سطره. أضفه من جديد إن لزم."
     Public Const EditUnitGoneLine As String = "وحدة أحد الأصناف لم تعد في بيانات هذا الجهاز، فأُخذت وحدته الأساسية بسعرها الحالي."
+    ''' <summary>تنبيه حفظ التعديل في قائمة المستندات: الرقم الجديد بعد الإلغاء وإعادة الإدخال محليًا.</summary>
     Public Const EditedStateFormat As String = "عُدّل برقم {0}"
     Public Const CurrencyAccountLine As String = "اختر حساب العملة الذي استلم العملة المشتراة."
     Public Const CurrencySaleAccountLine As String = "اختر حساب العملة الذي سُحبت منه العملة المباعة."
@@ -241,7 +245,15 @@ Partial Public NotInheritable Class SilaOfflineDeskController
 
     Private _disposed As Boolean
 
+    ''' <summary>
+    ''' Ledger names keyed by id. Built on the first AccountName lookup that misses both the
+    ''' accounts and the book cash accounts, and never rebuilt here. A ledger that changes later is
+    ''' not seen unless this is reset to Nothing.
+    ''' </summary>
     Private _ledgerNames As Dictionary(Of Long, String)
+    ''' <summary>
+    ''' Created empty on first use by PendingParties. Callers add to that same list.
+    ''' </summary>
     Private _pendingParties As List(Of SilaDeskParty)
     ''' <summary>
     ''' Nothing is a third state apart from True and False, so a test on this field must handle

@@ -12,6 +12,10 @@ Partial Public NotInheritable Class SilaWebPrints
 
     Private Shared lastBrandingUtc As DateTime = DateTime.MinValue
 
+    ''' <summary>
+    ''' Sheet document types whose invoices may get a delivery note appended. All other types always
+    ''' print the invoice alone.
+    ''' </summary>
     Private Shared ReadOnly DeliveryNoteTypes As Long() = New Long() {1, 2, 3, 4, 5, 6, 17}
     Private Shared ReadOnly ReportNamePattern As New Regex("^[a-z0-9_]{1,40}$")
     Private Shared ReadOnly ReportFunctionPattern As New Regex("^v1_fn_[a-z0-9_]{1,40}$")

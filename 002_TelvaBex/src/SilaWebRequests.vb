@@ -189,6 +189,9 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Const ImportMaxColumns As Integer = 100
     ' Cards stay below the server JSON-response proof budget; documents stay numerous but line-bounded.
     Private Const ImportMaxCardRows As Integer = 2000
+    ''' <summary>
+    ''' Sent to clients as max_lines.
+    ''' </summary>
     Private Const ImportMaxDocumentRows As Integer = 200
 
     ' Lifecycle-blocking rejections keyed on Request.Origin.

@@ -66,7 +66,7 @@ Module TelvaBexModule
 
     Public DefultDataBaseName = ""
 
-    Public OBJ As New VelratoDataAccess
+    Public OBJ As New SilaDataAccess
     Public ERR As String = "" 'رسالة الخطأ
     Public ProgSerialNo As Object = ""
     Public IsOldDataBase = False
@@ -244,7 +244,7 @@ Module TelvaBexModule
 
     <Obsolete("S-C310: use RefreshAccountOneFormula (VelratoInventoryAtomicOperations.RefreshAccount).")>
     Friend Sub SetTreeMelsavel_Legacy(TreeID As Long, operationConnectionString As String, Optional requireSuccessfulSql As Boolean = False)
-        Dim _OBJ As New VelratoDataAccess
+        Dim _OBJ As New SilaDataAccess
         _OBJ.SQLconn.ConnectionString = operationConnectionString
 
         Try
@@ -380,7 +380,7 @@ Module TelvaBexModule
                                        waitForUpdates As Boolean,
                                        operationConnectionString As String,
                                        Optional requireSuccessfulSql As Boolean = False)
-        Dim _OBJ As New VelratoDataAccess
+        Dim _OBJ As New SilaDataAccess
         _OBJ.SQLconn.ConnectionString = operationConnectionString
 
         ' The Using disposes only this call's private connection; the module-wide OBJ is not
@@ -464,7 +464,7 @@ Module TelvaBexModule
     Private Sub SetTreeCurrSarf_Legacy(SelectedTreeID As Integer,
                                        operationConnectionString As String,
                                        Optional requireSuccessfulSql As Boolean = False)
-        Dim _OBJ As New VelratoDataAccess
+        Dim _OBJ As New SilaDataAccess
         _OBJ.SQLconn.ConnectionString = operationConnectionString
         Using _OBJ.SQLconn
 
@@ -528,7 +528,7 @@ Module TelvaBexModule
     ''' <summary>
     ''' Builds every statement needed to rebuild the TblTreeMelsavel table for one account or all accounts.
     ''' </summary>
-    Private Iterator Function BuildTreeCurrencyStatements(_OBJ As VelratoDataAccess,
+    Private Iterator Function BuildTreeCurrencyStatements(_OBJ As SilaDataAccess,
                                                           SelectedTreeID As Integer,
                                                           Query As String,
                                                           treeTable As DataTable,
@@ -660,7 +660,7 @@ Module TelvaBexModule
                               HarakaType As String,
                               HarakaWasf As String)
         If Not SilaReferenceMode.Active Then
-            Dim historyOBJ As New VelratoDataAccess
+            Dim historyOBJ As New SilaDataAccess
             historyOBJ.SQLconn.ConnectionString = OBJ.SQLconn.ConnectionString
 
             Dim userDec As Decimal = 0
@@ -738,7 +738,7 @@ Module TelvaBexModule
         Dim operationConnectionString = OBJ.SQLconn.ConnectionString
 
         Task.Run(Sub()
-                     Dim batchOBJ As New VelratoDataAccess
+                     Dim batchOBJ As New SilaDataAccess
                      Try
                          batchOBJ.SQLconn.ConnectionString = operationConnectionString
                          batchOBJ.AddUserHistoryRows(validEntries)
@@ -903,7 +903,7 @@ Module TelvaBexModule
         ' An empty result means no lines were written and no error occurred.
         If qaidID = 0 OrElse treeID = 0 OrElse currID = 0 OrElse currID = OBJ.ToDec(SysCurrID) Then Return ""
 
-        Dim settlementOBJ As New VelratoDataAccess
+        Dim settlementOBJ As New SilaDataAccess
         ' This reuses OBJ's connection object instead of opening another one.
         settlementOBJ.SQLconn = OBJ.SQLconn
 
@@ -978,7 +978,7 @@ Module TelvaBexModule
             End If
 
             Dim baseSqlCommand As String = settlementOBJ.AddFieldRow("TblQaid",
-                                                                     VelratoDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                                                     SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                                                          {"QaidID", qaidID},
                                                                          {"DocumentType", documentType},
                                                                          {"DocumentID", documentID},
@@ -1003,7 +1003,7 @@ Module TelvaBexModule
             Else
                 ' الحساب الثاني يسجل جانب المفارقة بالعملة.
                 Dim currSqlCommand As String = settlementOBJ.AddFieldRow("TblQaid",
-                                                                         VelratoDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                                                         SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                                                              {"QaidID", qaidID},
                                                                              {"DocumentType", documentType},
                                                                              {"DocumentID", documentID},

@@ -1707,7 +1707,7 @@ Friend Class VelratoAccountEditorForm
             If _settlementAccount Then
                 Dim settlementId As Long = CLng([OBJ].ToDec(ShiftSettlementTreeID.Text, Nothing))
                 ShiftSettlementTreeName.Text = If(settlementId = 0, "",
-                                                  VelratoShiftService.GetTreeDisplayName(settlementId))
+                                                  SilaShiftService.GetTreeDisplayName(settlementId))
             End If
         End Using
         ' The snapshot is taken after the loading block, so the baseline holds exactly what the

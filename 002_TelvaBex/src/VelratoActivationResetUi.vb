@@ -13,7 +13,7 @@ Public NotInheritable Class VelratoActivationResetUi
     Public Shared Async Function ConfirmAndSuspendAsync(owner As IWin32Window) As Task(Of Boolean)
         ' Captured once before asking, so the dialog wording and the suspend call use the same
         ' licence route.
-        Dim work = VelratoActivationRuntime.CaptureLicenseWork()
+        Dim work = SilaActivationRuntime.CaptureLicenseWork()
         Dim firstSentence = If(work.Route = SilaLicenseRoute.Grouped,
                         "سيُلغى أولاً تفعيل هذا الجهاز لهذه الشركة، وتبقى الأجهزة الأخرى في الاشتراك كما هي.",
                         "سيُمسح أولاً التفعيل من هذا الجهاز، دون حذف قواعد بيانات الشركات أو ملفات البرنامج.")
@@ -33,7 +33,7 @@ Public NotInheritable Class VelratoActivationResetUi
         Try
             ' Runs off the UI thread; the await resumes on the form's context, so the warning
             ' below shows on the UI thread.
-            If Await Task.Run(Function() VelratoActivationRuntime.SuspendCodeAndClearLocalActivation(work)) Then
+            If Await Task.Run(Function() SilaActivationRuntime.SuspendCodeAndClearLocalActivation(work)) Then
                 Return True
             End If
             ShowLocalCleanupFailure(owner)

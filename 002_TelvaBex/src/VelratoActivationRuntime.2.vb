@@ -1,4 +1,4 @@
-Partial Public Module VelratoActivationRuntime
+Partial Public Module SilaActivationRuntime
 
     Public Function ActivationStatusCaption(work As SilaLicenseWork) As String
         SyncLock LicenseSession.Gate
@@ -60,7 +60,7 @@ Partial Public Module VelratoActivationRuntime
 
     Public Sub RecordLicenseClockCheckpoint(Optional work As SilaLicenseWork = Nothing)
         ' Managed cloud entitlement keeps no local clock checkpoints.
-        If VelratoCloudRuntime.UsesManagedEntitlement Then
+        If SilaCloudRuntime.UsesManagedEntitlement Then
             Return
         End If
 
@@ -302,8 +302,8 @@ Partial Public Module VelratoActivationRuntime
     Private Function InitializeCloudEntitlement() As SilaLocalLicenseInitializationResult
         ' Memory is cleared first, so a denied entitlement leaves no earlier activation behind.
         ClearLocalActivationMemory()
-        Dim selected = VelratoCloudRuntime.SelectedCloudCompany
-        Dim allowed = VelratoCloudRuntime.CloudEntitlementAllowed
+        Dim selected = SilaCloudRuntime.SelectedCloudCompany
+        Dim allowed = SilaCloudRuntime.CloudEntitlementAllowed
 
         If allowed Then
             ' The "N" format gives 32 hex digits with no hyphens.
@@ -317,13 +317,13 @@ Partial Public Module VelratoActivationRuntime
                 If(ModernLicenseKind = "Subscription", "Subscription", "Trail Version"))
             ModernLicenseStatus = "Active"
             IsModernLicense = True
-            ActivationModule = String.Join("|", VelratoCloudRuntime.EffectiveCloudFeatures)
+            ActivationModule = String.Join("|", SilaCloudRuntime.EffectiveCloudFeatures)
             PermissionList = ActivationModule
-            ActivationDateTime = VelratoCloudRuntime.TrustedCloudUtc.ToLocalTime()
+            ActivationDateTime = SilaCloudRuntime.TrustedCloudUtc.ToLocalTime()
             ' Only "TrialActive" uses the trial expiry. A missing expiry becomes Date.MaxValue,
             ' meaning no end date.
             ActivationExpireDate = If(selected.Lifecycle = "TrialActive", selected.TrialExpiresUtc, selected.LicenseExpiresUtc).GetValueOrDefault(Date.MaxValue).ToLocalTime()
-            LastLicenseVerifiedUtc = VelratoCloudRuntime.TrustedCloudUtc
+            LastLicenseVerifiedUtc = SilaCloudRuntime.TrustedCloudUtc
             LastLicenseServerUtc = LastLicenseVerifiedUtc
             MaximumLicensedDevices = 1
             ' Subscriptions are warned 7 days before expiry. Every other kind is warned 3 days
@@ -341,7 +341,7 @@ Partial Public Module VelratoActivationRuntime
         Dim result As New SilaLocalLicenseInitializationResult With {
             .LicenseWork = CaptureLicenseWork(),
             .Status = If(allowed, SilaLocalLicenseInitializationStatus.Activated, SilaLocalLicenseInitializationStatus.Denied),
-            .Message = If(allowed, VelratoCloudRuntime.TrialCaption(Nothing), "")}
+            .Message = If(allowed, SilaCloudRuntime.TrialCaption(Nothing), "")}
 
         If Not allowed Then
             DescribeCloudDenial(selected, result)

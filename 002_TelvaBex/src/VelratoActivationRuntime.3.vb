@@ -2,17 +2,17 @@ Imports System.Security.Cryptography
 Imports System.Text
 Imports Microsoft.Win32
 
-Partial Public Module VelratoActivationRuntime
+Partial Public Module SilaActivationRuntime
 
     Private Sub DescribeCloudDenial(company As SilaCloudCompany, result As SilaLocalLicenseInitializationResult)
-        Dim denial = VelratoCloudRuntime.LastRefreshFailure
-        Dim trustedUtc = VelratoCloudRuntime.TrustedCloudUtc
+        Dim denial = SilaCloudRuntime.LastRefreshFailure
+        Dim trustedUtc = SilaCloudRuntime.TrustedCloudUtc
         result.Caption = "حالة الشركة"
         result.IsTransient = False
         ' The checks run in priority order. A confirmed server denial supplies its own message,
         ' then a blocked license, then an expired trial, then an expired paid subscription.
         ' Anything else is shown as a transient connection problem.
-        If VelratoCloudRuntime.IsConfirmedDenial(denial) Then
+        If SilaCloudRuntime.IsConfirmedDenial(denial) Then
             result.Message = denial.Message
         ElseIf company IsNot Nothing AndAlso company.LicenseBlocked Then
             ' Blocking is reported before the expiry checks, so a blocked company is shown as

@@ -1,7 +1,7 @@
 Imports System.Diagnostics
 Imports TelvaBex.JsonActivationHelper
 
-Partial Public Module VelratoActivationRuntime
+Partial Public Module SilaActivationRuntime
 
     Private Function EnsureLocalLicenseInitializedCore(forceReload As Boolean) As SilaLocalLicenseInitializationResult
         SyncLock LocalLicenseLock

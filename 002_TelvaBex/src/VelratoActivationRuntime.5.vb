@@ -5,7 +5,7 @@ Imports System.Runtime.CompilerServices
 Imports System.Security.Cryptography
 Imports Newtonsoft.Json
 
-Partial Public Module VelratoActivationRuntime
+Partial Public Module SilaActivationRuntime
 
     Private Sub SaveCurrentLicenseSnapshot(confirmedLicFlag As Boolean, moduleText As String, authority As VelratoLicenseAuthorityDecision)
         ' A stop must carry a real server time. DateTime.MinValue counts as missing. The throw

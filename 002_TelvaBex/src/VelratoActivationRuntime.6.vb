@@ -2,7 +2,7 @@ Imports Newtonsoft.Json.Linq
 Imports System.Security.Cryptography
 Imports DevExpress.Xpo.DB
 
-Partial Public Module VelratoActivationRuntime
+Partial Public Module SilaActivationRuntime
 
     Private Function BuildAuthoritativeStopMessage(
         ByVal resultCode As String,
@@ -420,7 +420,7 @@ Partial Public Module VelratoActivationRuntime
                 Dim coordinator As SilaGroupedCoordinator = Nothing
                 Dim response = result.Response
                 Dim management = result.Management
-                If VelratoCloudRuntime.SaveManagedActivation(response, paths) = True Then
+                If SilaCloudRuntime.SaveManagedActivation(response, paths) = True Then
                     result.ManagedSaved = True
                     ' Sentinels are pruned only after the managed activation saved. A failed save
                     ' leaves them in place.
@@ -479,7 +479,7 @@ Partial Public Module VelratoActivationRuntime
         If LicenseSession.UsingRememberedIdentity Then Return False
         ' Resuming only applies to the TelvaBex application without managed entitlement and without
         ' a remembered identity.
-        If VelratoCloudRuntime.UsesManagedEntitlement OrElse
+        If SilaCloudRuntime.UsesManagedEntitlement OrElse
                Convert.ToString(My.Settings.ApplicationName_).Trim() <> "TelvaBex" Then
             Return False
         End If

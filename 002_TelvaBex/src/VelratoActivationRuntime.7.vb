@@ -4,7 +4,7 @@ Imports System.Data.SqlClient
 Imports System.IO
 Imports System.Text.Json
 
-Partial Public Module VelratoActivationRuntime
+Partial Public Module SilaActivationRuntime
 
     Public Function ReplacementOutcomeMessage(result As SilaActivationReplacementResult) As String
         ' The online-required status is checked before the null check and before Allowed, so it

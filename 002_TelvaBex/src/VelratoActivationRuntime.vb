@@ -5,7 +5,7 @@ Imports System.IO
 
 Imports System.Threading
 
-Partial Public Module VelratoActivationRuntime
+Partial Public Module SilaActivationRuntime
 
     ''' <summary>
     ''' The grouped root lives under CommonApplicationData\VelratoLic and is resolved from the
@@ -99,8 +99,8 @@ Partial Public Module VelratoActivationRuntime
 
         SyncLock LicenseSession.Gate
             ' Managed cloud entitlement takes precedence over both grouped and legacy checks.
-            If VelratoCloudRuntime.UsesManagedEntitlement Then
-                allowed = VelratoCloudRuntime.IsCloudFeatureAllowed(permissionTag)
+            If SilaCloudRuntime.UsesManagedEntitlement Then
+                allowed = SilaCloudRuntime.IsCloudFeatureAllowed(permissionTag)
                 Return True
             End If
             ' False means this check does not apply on the legacy route. In that case allowed is
@@ -196,10 +196,10 @@ Partial Public Module VelratoActivationRuntime
 
         ' Local activation memory is cleared only under managed entitlement. The cloud selection
         ' is cleared before the session's company.
-        If VelratoCloudRuntime.UsesManagedEntitlement Then
+        If SilaCloudRuntime.UsesManagedEntitlement Then
             ClearLocalActivationMemory()
         End If
-        VelratoCloudRuntime.ClearCloudSelection()
+        SilaCloudRuntime.ClearCloudSelection()
         LicenseSession.ClearCompany()
     End Sub
 
@@ -358,8 +358,8 @@ Partial Public Module VelratoActivationRuntime
         SyncLock LicenseSession.Gate
             ' The order matters: cloud entitlement first, then legacy storage, then grouped
             ' evaluation.
-            If VelratoCloudRuntime.UsesManagedEntitlement Then
-                Return VelratoCloudRuntime.CloudEntitlementAllowed
+            If SilaCloudRuntime.UsesManagedEntitlement Then
+                Return SilaCloudRuntime.CloudEntitlementAllowed
             End If
             If CanUseLegacy() Then
                 Return LegacyEntry(Function() LoadLocalLicenseLegacy(recoverFromJson))
@@ -381,7 +381,7 @@ Partial Public Module VelratoActivationRuntime
                     .Message = "STALE_CONTEXT",
                     .LicenseWork = work}
             End If
-            If VelratoCloudRuntime.UsesManagedEntitlement Then
+            If SilaCloudRuntime.UsesManagedEntitlement Then
                 Return InitializeCloudEntitlement()
             End If
             If CanUseLegacy() Then
@@ -455,17 +455,17 @@ Partial Public Module VelratoActivationRuntime
                 .ResultCode = "BRANCH_ONLINE_REQUIRED",
                 .Message = "التفعيل يحتاج الاتصال بالشركة. انتظر عودة الاتصال."}
         End If
-        If VelratoCloudRuntime.UsesManagedEntitlement Then
+        If SilaCloudRuntime.UsesManagedEntitlement Then
             Try
                 ' Runs on the thread pool and blocks outside the gate. The async continuations
                 ' then do not need the calling thread, which may be the UI thread.
-                Task.Run(Function() VelratoCloudRuntime.RefreshAsync(CancellationToken.None)).GetAwaiter().GetResult()
+                Task.Run(Function() SilaCloudRuntime.RefreshAsync(CancellationToken.None)).GetAwaiter().GetResult()
                 If Not LicenseSession.IsCurrent(work) Then
                     Return StaleGroupedRefresh()
                 End If
                 Return New SilaLicenseRefreshResult With {
                     .LicenseWork = work,
-                    .Status = If(VelratoCloudRuntime.CloudEntitlementAllowed,
+                    .Status = If(SilaCloudRuntime.CloudEntitlementAllowed,
                         SilaLicenseRefreshStatus.Refreshed,
                         SilaLicenseRefreshStatus.Revoked)}
             Catch ex As Exception
@@ -536,18 +536,18 @@ Partial Public Module VelratoActivationRuntime
     Public Function EvaluateLocalLicense(Optional nowUtc As Date? = Nothing) As LicenseRuntimeDecision
 
         SyncLock LicenseSession.Gate
-            If VelratoCloudRuntime.UsesManagedEntitlement Then
-                Dim cloudAllowed = VelratoCloudRuntime.CloudEntitlementAllowed
-                Dim company = VelratoCloudRuntime.SelectedCloudCompany
+            If SilaCloudRuntime.UsesManagedEntitlement Then
+                Dim cloudAllowed = SilaCloudRuntime.CloudEntitlementAllowed
+                Dim company = SilaCloudRuntime.SelectedCloudCompany
                 ' Warning windows use the trusted cloud clock: 3 days before trial expiry and 7
                 ' days before subscription expiry. For example, a subscription ending on day 10
                 ' warns from day 3, because 3 + 7 >= 10.
                 Dim cloudWarning = cloudAllowed AndAlso (
                     (company.Lifecycle = "TrialActive" AndAlso company.TrialExpiresUtc.HasValue AndAlso
-                        company.TrialExpiresUtc.Value.ToUniversalTime() <= VelratoCloudRuntime.TrustedCloudUtc.AddDays(3)) OrElse
+                        company.TrialExpiresUtc.Value.ToUniversalTime() <= SilaCloudRuntime.TrustedCloudUtc.AddDays(3)) OrElse
                     (company.Lifecycle = "Paid" AndAlso company.LicenseKind = "Subscription" AndAlso
                         company.LicenseExpiresUtc.HasValue AndAlso
-                        company.LicenseExpiresUtc.Value.ToUniversalTime() <= VelratoCloudRuntime.TrustedCloudUtc.AddDays(7)))
+                        company.LicenseExpiresUtc.Value.ToUniversalTime() <= SilaCloudRuntime.TrustedCloudUtc.AddDays(7)))
                 ' ExpiringSoon takes precedence over Valid. The last argument is True exactly when
                 ' use is not allowed.
                 Return New LicenseRuntimeDecision(cloudAllowed,
@@ -573,8 +573,8 @@ Partial Public Module VelratoActivationRuntime
     Public Function EffectiveLicenseUtc() As Date
 
         SyncLock LicenseSession.Gate
-            If VelratoCloudRuntime.UsesManagedEntitlement Then
-                Return VelratoCloudRuntime.TrustedCloudUtc
+            If SilaCloudRuntime.UsesManagedEntitlement Then
+                Return SilaCloudRuntime.TrustedCloudUtc
             End If
             If CanUseLegacy() Then
                 Return EffectiveLicenseUtcLegacy()
@@ -598,16 +598,17 @@ Partial Public Module VelratoActivationRuntime
     Private ReadOnly RefreshLock As New Object
     Private ReadOnly LocalLicenseLock As New Object
     Private Const ProgramDataLoadAttempts As Integer = 3
-    Private _isLocalLicenseInitialized As Boolean
     Private _lastLocalLicenseLoadFailed As Boolean
+    ''' <summary>
+    ''' Fields from here hold the last accepted authority decision. A successful activation sets
+    ''' them to ACTIVE with stop scope NONE.
+    ''' </summary>
     Private _localAuthorityDecision As String = "UNKNOWN"
     Private _localAuthorityResultCode As String = "UNKNOWN"
     Private _localAuthorityStopScope As String = "NONE"
-    Private _localAuthorityDecisionUtc As Date?
     Private _localLicenseSource As String = "NONE"
     Private _billingStartsAtUtc As Date?
     Private _allowEarlyActivation As Boolean
-    Private _localMachineProtected As Boolean
     Private _lastObservedUtc As Date
     Private _serverClockUtc As Date
     Private _serverClock As Stopwatch

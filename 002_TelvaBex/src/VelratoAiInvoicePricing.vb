@@ -18,11 +18,11 @@ Friend NotInheritable Class VelratoAiInvoicePricing
     ''' field stays Nothing, and Resolve then returns lines that have names but no price.
     ''' </summary>
     Private Shared ReadOnly UnitPriceMethod As Reflection.MethodInfo =
-        GetType(VelratoWebRequests).GetMethod("DesktopUnitPrice", Flags)
+        GetType(SilaWebRequests).GetMethod("DesktopUnitPrice", Flags)
     Private Shared ReadOnly MarkupMethod As Reflection.MethodInfo =
-        GetType(VelratoWebRequests).GetMethod("BookMarkupOf", Flags)
+        GetType(SilaWebRequests).GetMethod("BookMarkupOf", Flags)
     Private Shared ReadOnly RoundingMethod As Reflection.MethodInfo =
-        GetType(VelratoWebRequests).GetMethod("TaqreepOn", Flags)
+        GetType(SilaWebRequests).GetMethod("TaqreepOn", Flags)
 
     Private Sub New()
     End Sub
@@ -112,7 +112,7 @@ Friend NotInheritable Class VelratoAiInvoicePricing
                 ' back, and early returns dispose it uncommitted, so nothing the engine writes is
                 ' kept.
                 Using tr = cn.BeginTransaction(System.Data.IsolationLevel.ReadCommitted)
-                    Dim user = VelratoWebRequests.LoadUser(cn, tr, userNo,
+                    Dim user = SilaWebRequests.LoadUser(cn, tr, userNo,
                                                         connectionString)
                     ' ملف المستند.
                     Dim sht = VelratoStoreRepository.Table(

@@ -375,7 +375,7 @@ Public Class VelratoArchiveCenterStore
         ' The archive runs unattended; evaluation of the document context
         ' permission prior cannot ask, so it is pre-computed natively as a
         ' generation here and carried by the exact background session.
-        Dim generation = VelratoPermissionPriorPolicyStore.CurrentNativeGeneration(ConnectionString, UserID)
+        Dim generation = SilaPermissionPriorPolicyStore.CurrentNativeGeneration(ConnectionString, UserID)
         VelratoPermissionEvaluator.Invalidate()
         Dim level As SilaDocumentClassificationLevel
         Using probe = OpenConnection()

@@ -9,7 +9,7 @@ Public Module VelratoBackupFolderService
 
     Public Function IsAutomaticBackupDisabled() As Boolean
 
-        If VelratoCloudRuntime.IsOnline Then Return True
+        If SilaCloudRuntime.IsOnline Then Return True
 
         Try
             If ProgDr Is Nothing Then Return False

@@ -47,7 +47,7 @@ Public NotInheritable Class VelratoBranchMigration
     Public Shared NetworkNamer As Func(Of String, String) = AddressOf NetworkNameOf
     Public Shared SettingsWriter As Action(Of String, String, String) = AddressOf WriteConnectionSettings
     Public Shared RegistryNameReader As Func(Of String) = AddressOf ReadRegistryName
-    Public Shared CloudBound As Func(Of Boolean) = Function() VelratoCloudRuntime.IsOnline
+    Public Shared CloudBound As Func(Of Boolean) = Function() SilaCloudRuntime.IsOnline
     Public Shared ServiceMover As Func(Of String, SilaBranchCompanyLinkData, String) = AddressOf MoveServiceToCompany
     Public Shared ServiceChildReader As Func(Of Boolean) = Function() SilaHeadlessCompanyHost.IsHeadless
     Public Shared MainMarkReader As Func(Of Boolean) = Function() My.Settings.IsMainServer

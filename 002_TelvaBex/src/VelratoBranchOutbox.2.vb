@@ -2,7 +2,7 @@ Imports System.Globalization
 Imports System.Text
 Imports Newtonsoft.Json.Linq
 
-Partial Public NotInheritable Class VelratoBranchOutbox
+Partial Public NotInheritable Class SilaBranchOutbox
 
     Partial Private NotInheritable Class Builder
 

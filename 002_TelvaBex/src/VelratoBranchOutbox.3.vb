@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Xml
 Imports Newtonsoft.Json.Linq
 
-Partial Public NotInheritable Class VelratoBranchOutbox
+Partial Public NotInheritable Class SilaBranchOutbox
 
     Private NotInheritable Class CaptureSpec
         Public Table, Family, Watermark, KeysSql, GuardKey, WaitColumn As String
@@ -88,7 +88,7 @@ Partial Public NotInheritable Class VelratoBranchOutbox
         End Function
         Public Shared Function FromJson(ByVal text As String) As WorkOrderState
             ' A missing "f" or "l" part leaves that part empty instead of failing.
-            Dim doc As JObject = VelratoBranchOutbox.ParseJson(text)
+            Dim doc As JObject = SilaBranchOutbox.ParseJson(text)
             Dim st As New WorkOrderState
             Dim fieldObj As JObject = TryCast(doc("f"), JObject)
             If fieldObj IsNot Nothing Then

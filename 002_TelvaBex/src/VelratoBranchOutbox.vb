@@ -1,23 +1,11 @@
 Imports Newtonsoft.Json.Linq
 
-Partial Public NotInheritable Class VelratoBranchOutbox
+Partial Public NotInheritable Class SilaBranchOutbox
 
     Partial Private NotInheritable Class Builder
 
-        Private ReadOnly _store As VelratoOfflineStore
-        Private ReadOnly _contract As VelratoBranchServerRow
         ' ختما الدليل والأصناف: ما دونهما موجود قبل الجلسة.
-        Private ReadOnly _treeMark As Long
-        Private ReadOnly _itemMark As Long
-        Private ReadOnly _result As SilaBranchOutboxRunResult
-        Private ReadOnly _partyMarks As Lazy(Of Long())
-        ''' <summary>
-        ''' This maps a store sequence number to its state, for deciding what a deleted card's
-        ''' request can still become.
-        ''' </summary>
-        Private _bySeq As Dictionary(Of Long, SilaOfflineStateInfo)
         ' رقم إصدار نسخة السيرفر (لإخفاء الميزات التي لا تدعمها نسختها).
-        Public CompanyVersion As String
 
         ' رقم أحدث علاقة فرع أُنشئت بعد الختم للحساب <paramref name="accountId"/>،
         ' أو 0 إن لم توجد.
@@ -207,13 +195,13 @@ Partial Public NotInheritable Class VelratoBranchOutbox
             End Try
             ' نسخة السيرفر الأقدم ترفض تعديل تصنيف الصنف: يبقى الصف في الطابور.
             If baselined AndAlso row.Family = "I" AndAlso fixedAddress.Contains("""field"":""category""") AndAlso
-               VelratoBranchOutbox.CompanyRefusesKind(ItemCategoryEditKey, CompanyVersion) Then
+               SilaBranchOutbox.CompanyRefusesKind(ItemCategoryEditKey, CompanyVersion) Then
                 Stay(row, ReasonCompanyOlder)
                 Return
             End If
             ' نسخة السيرفر الأقدم ترفض خانة slabs: يبقى الصف في الطابور.
             If row.Family = "I" AndAlso fixedAddress.Contains("""slabs"":[") AndAlso
-               VelratoBranchOutbox.CompanyRefusesKind(kind & SlabsFieldKey, CompanyVersion) Then
+               SilaBranchOutbox.CompanyRefusesKind(kind & SlabsFieldKey, CompanyVersion) Then
                 Stay(row, ReasonCompanyOlder)
                 Return
             End If

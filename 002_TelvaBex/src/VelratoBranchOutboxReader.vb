@@ -1316,7 +1316,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
         ' Text cells travel as text and decimal or floating cells as Decimal; anything else goes
         ' through Convert.ToInt64. A listed column must therefore hold a value that converts to an
         ' integer.
-        For Each column In VelratoWebRequests.ReservationColumns
+        For Each column In SilaWebRequests.ReservationColumns
             If hasValue(column) Then
                 Dim cell As Object = h(column)
                 If TypeOf cell Is String Then

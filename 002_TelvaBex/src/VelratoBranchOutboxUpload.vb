@@ -215,7 +215,7 @@ Public NotInheritable Class VelratoBranchOutboxUpload
                 Return result
             End If
             Dim runResult As SilaBranchOutboxRunResult =
-                VelratoBranchOutbox.RunOnce(branchConnectionString, store, 1, 500)
+                SilaBranchOutbox.RunOnce(branchConnectionString, store, 1, 500)
             result.Built = runResult.Sealed
             Dim link As SilaBranchCompanyLinkData = Nothing
             If Not TryReadLink(store.Folder, link) Then
@@ -242,9 +242,9 @@ Public NotInheritable Class VelratoBranchOutboxUpload
                 result.Message = "مستندات هذا الفرع لم تُرسل لأن النسخة لا تخص الشركة المتصلة."
                 Return result
             End If
-            If VelratoBranchOutbox.CompanyBelowMinimum(RecordCompanyVersion(branchConnectionString, connectionString)) Then
+            If SilaBranchOutbox.CompanyBelowMinimum(RecordCompanyVersion(branchConnectionString, connectionString)) Then
                 result.Status = "company_older"
-                result.Message = VelratoBranchOutbox.ReasonLine("COMPANY_OLDER")
+                result.Message = SilaBranchOutbox.ReasonLine("COMPANY_OLDER")
                 MirrorQuietly(branchConnectionString, store)
                 Return result
             End If
@@ -312,7 +312,7 @@ Public NotInheritable Class VelratoBranchOutboxUpload
         End Try
         ' Only a non-empty version is recorded. A failed read returns empty and records
         ' nothing.
-        If version.Length > 0 Then VelratoBranchOutbox.NoteCompanyVersion(branchConnectionString, version)
+        If version.Length > 0 Then SilaBranchOutbox.NoteCompanyVersion(branchConnectionString, version)
         Return version
     End Function
 
@@ -324,7 +324,7 @@ Public NotInheritable Class VelratoBranchOutboxUpload
     Public Shared Function ReadAnswersIfWaiting(branchConnectionString As String) As Integer
         If Interlocked.Exchange(_answersBusy, 1) = 1 Then Return -1
         Try
-            Dim counts As SilaBranchOutboxCounts = VelratoBranchOutbox.ReadCounts(branchConnectionString)
+            Dim counts As SilaBranchOutboxCounts = SilaBranchOutbox.ReadCounts(branchConnectionString)
             If counts Is Nothing OrElse Not counts.CaptureInstalled OrElse
                counts.Sent + counts.WaitingAtCompany <= 0 Then Return 0
             Dim reason As String = String.Empty
@@ -364,7 +364,7 @@ Public NotInheritable Class VelratoBranchOutboxUpload
 
     Private Shared Sub MirrorQuietly(branchConnectionString As String, store As VelratoOfflineStore)
         Try
-            VelratoBranchOutbox.MirrorStates(branchConnectionString, store)
+            SilaBranchOutbox.MirrorStates(branchConnectionString, store)
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             Trace.WriteLine("Branch outbox mirror: " & ex.GetType().Name)
         End Try
@@ -377,7 +377,7 @@ Public NotInheritable Class VelratoBranchOutboxUpload
             If store Is Nothing Then Return "store_busy"
             If Not store.IsProvisioned Then Return "not_provisioned"
             ' Pending documents are sealed first so the exported file includes them.
-            VelratoBranchOutbox.RunOnce(branchConnectionString, store, 5, 500)
+            SilaBranchOutbox.RunOnce(branchConnectionString, store, 5, 500)
             Dim fileResult As SilaOfflineFileExportResult =
                 VelratoOfflineFileSync.Export(store, targetFolder, Nothing)
             filePath = fileResult.FilePath

@@ -60,7 +60,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
     Public Shared StripeLimitBytes As Long = 1800L * 1024 * 1024
     Public Shared StripeTargetBytes As Long = 1500L * 1024 * 1024
 
-    Public Shared CloudBoundProbe As Func(Of Boolean) = Function() VelratoCloudRuntime.IsOnline
+    Public Shared CloudBoundProbe As Func(Of Boolean) = Function() SilaCloudRuntime.IsOnline
 
     Public Shared AdoptLinkAfterSeed As Boolean = True
     Public Shared WorkFolderOverride As String = String.Empty
@@ -1462,7 +1462,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
 
     Private Shared Async Function RegisterCloudDeviceAsync(companyDatabase As String, branchId As Long, token As CancellationToken) As Task(Of VelratoBranchCloudDeviceData)
 
-        Dim company As SilaCloudCompany = VelratoCloudRuntime.Profile.Companies.SingleOrDefault(
+        Dim company As SilaCloudCompany = SilaCloudRuntime.Profile.Companies.SingleOrDefault(
             Function(c) String.Equals(c.DatabaseName, companyDatabase, StringComparison.OrdinalIgnoreCase))
 
         ' Companies are matched by database name, ignoring case. SingleOrDefault throws if two
@@ -1470,7 +1470,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
         If company Is Nothing Then Throw New InvalidOperationException("company")
 
         ' A new RequestId is sent on each call.
-        Dim grant = Await VelratoCloudRuntime.RequestAsync(Of VelratoBranchCloudGrant)(HttpMethod.Post, "v1/companies/" & company.CompanyId.ToString() & "/branch-copy-devices", New With {.RequestId = Guid.NewGuid(), .BranchId = branchId, .DeviceName = Environment.MachineName}, token, Nothing, Nothing).ConfigureAwait(False)
+        Dim grant = Await SilaCloudRuntime.RequestAsync(Of VelratoBranchCloudGrant)(HttpMethod.Post, "v1/companies/" & company.CompanyId.ToString() & "/branch-copy-devices", New With {.RequestId = Guid.NewGuid(), .BranchId = branchId, .DeviceName = Environment.MachineName}, token, Nothing, Nothing).ConfigureAwait(False)
 
         ' Only a 64-character token is accepted, the same length TryRotateAsync requires.
         If grant Is Nothing OrElse String.IsNullOrWhiteSpace(grant.Token) OrElse grant.Token.Length <> 64 Then Throw New InvalidOperationException("grant")
@@ -1481,7 +1481,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
             .CompanyDatabase = companyDatabase.Trim(),
             .CompanyId = company.CompanyId,
             .BranchID = CInt(branchId),
-            .ServiceUrl = VelratoCloudRuntime.ServiceUrl,
+            .ServiceUrl = SilaCloudRuntime.ServiceUrl,
             .DeviceId = grant.DeviceId,
             .Token = grant.Token,
             .RegisteredTicks = DateTime.UtcNow.Ticks}
@@ -1678,7 +1678,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
                     Dim tell As New CloudProgress(progress)
 
                     Try
-                        Await VelratoCloudRuntime.DownloadBackupFileAsync(address, cloud.Token, link, info, target, tell, token,
+                        Await SilaCloudRuntime.DownloadBackupFileAsync(address, cloud.Token, link, info, target, tell, token,
                             CancellationToken.None, CloudHandlerFactory.Invoke(), True).ConfigureAwait(False)
                         ' Bytes pulled are estimated as the full size minus what the partial file
                         ' held when this round began.

@@ -166,7 +166,7 @@ Public NotInheritable Class VelratoBranchSync
         If SendOverride Is Nothing Then
             ' Only on the real path. With SendOverride set, both retry passes are skipped and the
             ' sequence does no I/O.
-            VelratoBranchOutbox.RetryRefused(localCs)
+            SilaBranchOutbox.RetryRefused(localCs)
         End If
         Dim sent As SilaBranchOutboxSendResult = If(SendOverride IsNot Nothing, SendOverride.Invoke(localCs), VelratoBranchOutboxUpload.SendNowInteractive(localCs))
         If SendOverride Is Nothing AndAlso sent IsNot Nothing Then
@@ -174,7 +174,7 @@ Public NotInheritable Class VelratoBranchSync
                 ' A second send happens only when the first reported failures and RetryRefused
                 ' requeued at least one document. The first result is kept if the second pass
                 ' returns Nothing.
-                If sent.Failed > 0 AndAlso VelratoBranchOutbox.RetryRefused(localCs) > 0 Then
+                If sent.Failed > 0 AndAlso SilaBranchOutbox.RetryRefused(localCs) > 0 Then
                     Dim again As SilaBranchOutboxSendResult = VelratoBranchOutboxUpload.SendNowInteractive(localCs)
                     If again IsNot Nothing Then
                         sent = again

@@ -6,7 +6,7 @@ Imports System.Text.RegularExpressions
 Imports System.Threading
 Imports Newtonsoft.Json.Linq
 
-Partial Friend NotInheritable Class VelratoCashierAgentHost
+Partial Friend NotInheritable Class SilaCashierAgentHost
 
     ' ── Print / operations --------------------------------------
 

@@ -5,7 +5,7 @@ Imports DevExpress.XtraReports.UI
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
-Partial Friend NotInheritable Class VelratoCashierAgentHost
+Partial Friend NotInheritable Class SilaCashierAgentHost
 
     Friend Shared Function BuildOfflineKitchen(item As QueueItem, payload As JObject, snapshot As JObject) As OfflineKitchenPlan
         Dim plan As New OfflineKitchenPlan()
@@ -224,7 +224,7 @@ Partial Friend NotInheritable Class VelratoCashierAgentHost
     End Function
     Private Shared Function AmountWords(amount As Decimal, currName As String) As String
         Try
-            Return Convert.ToString(New VelratoDataAccess().NumericStrings(CObj(amount), currName, "جزء"), System.Globalization.CultureInfo.InvariantCulture)
+            Return Convert.ToString(New SilaDataAccess().NumericStrings(CObj(amount), currName, "جزء"), System.Globalization.CultureInfo.InvariantCulture)
         Catch
             Return ""
         End Try

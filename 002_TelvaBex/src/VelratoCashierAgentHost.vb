@@ -5,7 +5,7 @@ Imports System.Collections.ObjectModel
 Imports Microsoft.Win32
 Imports Newtonsoft.Json.Linq
 
-Partial Friend NotInheritable Class VelratoCashierAgentHost
+Partial Friend NotInheritable Class SilaCashierAgentHost
 
     Public Const AgentFlag As String = "--cashier-agent"
     Public Const InstallFlag As String = "--cashier-agent-install"
@@ -19,13 +19,9 @@ Partial Friend NotInheritable Class VelratoCashierAgentHost
     ''' </summary>
     Public Const MutexName As String = "Local\VelratoCashierAgent"
     Public Const StopEventName As String = "Local\VelratoCashierAgentStop"
-    Public Const Port As Integer = 9471
     Public Const TrayText As String = "مساعد كاشير سيلا ويب"
-    Public Const PortInUseText As String = "المنفذ 9471 مستخدم"
 
-    Private Const LogLimitBytes As Long = 1024 * 1024
 
-    Private Shared _testMode As Boolean
     Private Shared _context As ApplicationContext
     Private Shared _tray As NotifyIcon
     Private Shared _stopEvent As Threading.EventWaitHandle
@@ -33,22 +29,14 @@ Partial Friend NotInheritable Class VelratoCashierAgentHost
     Private Shared _statusForm As SilaCashierAgentStatusForm
     Private Shared _startedUtc As DateTime
 
-    Private Shared _pairing As AgentPairing
-    Private Shared _snapshotText As String
-    Private Shared _snapshot As JObject
 
     ''' <summary>
     ''' 12 × 1024 × 1024 = 12,582,912 bytes.
     ''' </summary>
     Private Const MaxBodyBytes As Long = 12 * 1024 * 1024
     Private Const MaxHeaderBytes As Integer = 32768
-    Private Shared _listener As Net.Sockets.TcpListener
-    Private Shared _serverThread As Threading.Thread
-    Private Shared _serverStopping As Boolean
-    Private Const MaxBatchItems As Integer = 20
     Private Shared _syncTimer As Threading.Timer
     Private Shared _syncBusy As Integer
-    Private Shared _lastSyncUtc As DateTime?
 
     ''' <summary>
     ''' Changing these bytes makes every existing .dat file unreadable. The agent would then start
@@ -66,6 +54,10 @@ Partial Friend NotInheritable Class VelratoCashierAgentHost
     ''' Job ids are compared case-sensitively.
     ''' </summary>
     Private Shared ReadOnly _printedJobs As New Dictionary(Of String, DateTime)(StringComparer.Ordinal)
+    ''' <summary>
+    ''' Ids being printed right now. A second request arriving mid-print is answered "duplicate"
+    ''' rather than printing in parallel.
+    ''' </summary>
     Private Shared ReadOnly _jobsInProgress As New HashSet(Of String)(StringComparer.Ordinal)
     ''' <summary>
     ''' Sixteen slots in total.

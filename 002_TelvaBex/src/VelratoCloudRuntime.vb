@@ -5,28 +5,23 @@ Imports System.Threading
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
-Partial Public NotInheritable Class VelratoCloudRuntime
+Partial Public NotInheritable Class SilaCloudRuntime
     Private Shared ReadOnly Store As New SilaCloudBindingStore(Path.Combine(
         Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData),
         "TelvaBex", "Cloud", "binding.dat"))
-    Private Shared _binding As VelratoCloudBinding
     Private Shared ReadOnly RefreshGate As New Object()
     Private Shared ReadOnly SharedClientGate As New Object()
-    Private Shared _profile As SilaCloudProfile
     Private Shared _initialized As Boolean
     Private Shared _selected As String = ""
-    Private Shared _loadFailure As Exception
     Private Shared _modeGeneration As Integer
     Private Shared ReadOnly ActivationInteraction As New AsyncLocal(Of ActivationCooldownInteraction)()
     Private Shared _modeCancellation As New CancellationTokenSource()
-    Private Shared _profileRequestVersion As Integer
     Private Shared _deviceAccess As VelratoCloudDeviceAccess
     Private Shared _scopeVersion As Integer
     Private Shared ReadOnly _deviceAccessAge As New Stopwatch()
     Private Shared ReadOnly _profileAge As New Stopwatch()
     Private Shared _refreshInFlight As Task
     Private Shared _refreshInFlightGeneration As Integer
-    Private Shared _lastRefreshFailure As Exception
     Private Shared _sharedClient As HttpClient
     Private Shared _sharedClientAddress As Uri
 
@@ -387,7 +382,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
         _modeCancellation = New CancellationTokenSource()
         retired.Cancel()
         retired.Dispose()
-        VelratoActivationRuntime.ClearLicenseCompany()
+        SilaActivationRuntime.ClearLicenseCompany()
         ClearDeviceAuthority()
         _profile = Nothing
         _selected = ""
@@ -568,7 +563,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
         _modeCancellation = New CancellationTokenSource()
         retired.Cancel()
         retired.Dispose()
-        VelratoActivationRuntime.ClearLicenseCompany()
+        SilaActivationRuntime.ClearLicenseCompany()
         ClearDeviceAuthority()
         VelratoReadOnlyDataLoader.ClearSessionCache()
         _selected = ""
@@ -612,7 +607,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
         ' Only the company session ends here. The tenant profile and the mode stay as they are.
         ClearDeviceAuthority()
         _selected = ""
-        VelratoActivationRuntime.ClearLicenseCompany()
+        SilaActivationRuntime.ClearLicenseCompany()
     End Sub
 
     Public Shared Function AdministrationSnapshotAsync(

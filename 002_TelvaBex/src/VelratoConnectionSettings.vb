@@ -83,14 +83,14 @@ Public NotInheritable Class VelratoConnectionSettings
             ' then My.Settings.
             Dim lc = System.Threading.Volatile.Read(_localCopy)
             If lc IsNot Nothing Then Return lc.Server
-            If VelratoCloudRuntime.IsOnline Then Return VelratoCloudRuntime.Profile.SqlServer
+            If SilaCloudRuntime.IsOnline Then Return SilaCloudRuntime.Profile.SqlServer
             Return My.Settings.server_name
         End Get
         Set(ByVal value As String)
             ' The echo check runs before the online guard, so writing back the snapshot's own
             ' value returns quietly even during an online binding.
             If IsLocalEcho(value, Function(p) p.Server) Then Return
-            If VelratoCloudRuntime.IsOnlineBinding Then Throw New InvalidOperationException("إعدادات الأونلاين تُدار من شاشة الربط.")
+            If SilaCloudRuntime.IsOnlineBinding Then Throw New InvalidOperationException("إعدادات الأونلاين تُدار من شاشة الربط.")
             My.Settings.server_name = value
         End Set
     End Property
@@ -99,12 +99,12 @@ Public NotInheritable Class VelratoConnectionSettings
         Get
             Dim lc = System.Threading.Volatile.Read(_localCopy)
             If lc IsNot Nothing Then Return lc.Login
-            If VelratoCloudRuntime.IsOnline Then Return VelratoCloudRuntime.Profile.SqlUser
+            If SilaCloudRuntime.IsOnline Then Return SilaCloudRuntime.Profile.SqlUser
             Return My.Settings.name_sa
         End Get
         Set(ByVal value As String)
             If IsLocalEcho(value, Function(p) p.Login) Then Return
-            If VelratoCloudRuntime.IsOnlineBinding Then Throw New InvalidOperationException("إعدادات الأونلاين تُدار من شاشة الربط.")
+            If SilaCloudRuntime.IsOnlineBinding Then Throw New InvalidOperationException("إعدادات الأونلاين تُدار من شاشة الربط.")
             My.Settings.name_sa = value
         End Set
     End Property
@@ -113,12 +113,12 @@ Public NotInheritable Class VelratoConnectionSettings
         Get
             Dim lc = System.Threading.Volatile.Read(_localCopy)
             If lc IsNot Nothing Then Return lc.LoginPassword
-            If VelratoCloudRuntime.IsOnline Then Return VelratoCloudRuntime.Profile.SqlPassword
+            If SilaCloudRuntime.IsOnline Then Return SilaCloudRuntime.Profile.SqlPassword
             Return My.Settings.pas_sa
         End Get
         Set(ByVal value As String)
             If IsLocalEcho(value, Function(p) p.LoginPassword) Then Return
-            If VelratoCloudRuntime.IsOnlineBinding Then Throw New InvalidOperationException("إعدادات الأونلاين تُدار من شاشة الربط.")
+            If SilaCloudRuntime.IsOnlineBinding Then Throw New InvalidOperationException("إعدادات الأونلاين تُدار من شاشة الربط.")
             My.Settings.pas_sa = value
         End Set
     End Property
@@ -128,11 +128,11 @@ Public NotInheritable Class VelratoConnectionSettings
     ''' </summary>
     Public Shared Property Company_db() As String
         Get
-            If VelratoCloudRuntime.IsOnline Then Return VelratoCloudRuntime.Profile.RegistryDatabase
+            If SilaCloudRuntime.IsOnline Then Return SilaCloudRuntime.Profile.RegistryDatabase
             Return My.Settings.Company_db
         End Get
         Set(ByVal value As String)
-            If VelratoCloudRuntime.IsOnlineBinding Then Throw New InvalidOperationException("إعدادات الأونلاين تُدار من شاشة الربط.")
+            If SilaCloudRuntime.IsOnlineBinding Then Throw New InvalidOperationException("إعدادات الأونلاين تُدار من شاشة الربط.")
             My.Settings.Company_db = value
         End Set
     End Property
@@ -144,12 +144,12 @@ Public NotInheritable Class VelratoConnectionSettings
         Get
             Dim lc = System.Threading.Volatile.Read(_localCopy)
             If lc IsNot Nothing Then Return lc.Database
-            If VelratoCloudRuntime.IsOnline Then Return VelratoCloudRuntime.SelectedDatabase
+            If SilaCloudRuntime.IsOnline Then Return SilaCloudRuntime.SelectedDatabase
             Return My.Settings.Database
         End Get
         Set(ByVal value As String)
             If IsLocalEcho(value, Function(p) p.Database) Then Return
-            If VelratoCloudRuntime.IsOnlineBinding Then Throw New InvalidOperationException("لا يُسمح بتغيير اتصال الشركة أثناء الجلسة.")
+            If SilaCloudRuntime.IsOnlineBinding Then Throw New InvalidOperationException("لا يُسمح بتغيير اتصال الشركة أثناء الجلسة.")
             My.Settings.Database = value
         End Set
     End Property
@@ -161,7 +161,7 @@ Public NotInheritable Class VelratoConnectionSettings
             ' the same classification wrapper as the desktop value.
             If lc IsNot Nothing Then Return VelratoDocumentClassificationRuntime.ForConnection(lc.ConnectionString(300))
             ' Online strings are returned without the classification wrapper.
-            If VelratoCloudRuntime.IsOnline Then Return VelratoCloudRuntime.ConnectionString(VelratoCloudRuntime.SelectedDatabase)
+            If SilaCloudRuntime.IsOnline Then Return SilaCloudRuntime.ConnectionString(SilaCloudRuntime.SelectedDatabase)
             Return VelratoDocumentClassificationRuntime.ForConnection(My.Settings.CnDataBase)
         End Get
         Set(ByVal value As String)
@@ -169,7 +169,7 @@ Public NotInheritable Class VelratoConnectionSettings
             ' 300-second snapshot string. Either one written back is ignored.
             If IsLocalEcho(value, Function(p) VelratoDocumentClassificationRuntime.ForConnection(p.ConnectionString(300))) Then Return
             If IsLocalEcho(value, Function(p) p.ConnectionString(300)) Then Return
-            If VelratoCloudRuntime.IsOnlineBinding Then Throw New InvalidOperationException("لا يُسمح بتغيير اتصال الشركة أثناء الجلسة.")
+            If SilaCloudRuntime.IsOnlineBinding Then Throw New InvalidOperationException("لا يُسمح بتغيير اتصال الشركة أثناء الجلسة.")
             My.Settings.CnDataBase = value
         End Set
     End Property
@@ -180,22 +180,22 @@ Public NotInheritable Class VelratoConnectionSettings
     ''' </summary>
     Public Shared Property CnServer() As String
         Get
-            If VelratoCloudRuntime.IsOnline Then Return VelratoCloudRuntime.ConnectionString(VelratoCloudRuntime.Profile.RegistryDatabase)
+            If SilaCloudRuntime.IsOnline Then Return SilaCloudRuntime.ConnectionString(SilaCloudRuntime.Profile.RegistryDatabase)
             Return My.Settings.CnServer
         End Get
         Set(ByVal value As String)
-            If VelratoCloudRuntime.IsOnlineBinding Then Throw New InvalidOperationException("لا يُسمح بتغيير اتصال الشركة أثناء الجلسة.")
+            If SilaCloudRuntime.IsOnlineBinding Then Throw New InvalidOperationException("لا يُسمح بتغيير اتصال الشركة أثناء الجلسة.")
             My.Settings.CnServer = value
         End Set
     End Property
 
     Public Shared Property serverCn() As String
         Get
-            If VelratoCloudRuntime.IsOnline Then Return VelratoCloudRuntime.ConnectionString(VelratoCloudRuntime.Profile.RegistryDatabase)
+            If SilaCloudRuntime.IsOnline Then Return SilaCloudRuntime.ConnectionString(SilaCloudRuntime.Profile.RegistryDatabase)
             Return My.Settings.serverCn
         End Get
         Set(ByVal value As String)
-            If VelratoCloudRuntime.IsOnlineBinding Then Throw New InvalidOperationException("لا يُسمح بتغيير اتصال الشركة أثناء الجلسة.")
+            If SilaCloudRuntime.IsOnlineBinding Then Throw New InvalidOperationException("لا يُسمح بتغيير اتصال الشركة أثناء الجلسة.")
             My.Settings.serverCn = value
         End Set
     End Property

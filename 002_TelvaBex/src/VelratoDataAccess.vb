@@ -8,7 +8,7 @@ Imports System.Linq
 Imports System.IO
 Imports System.Globalization
 Imports PrivaFen.MainLibalary
-Partial Public Class VelratoDataAccess
+Partial Public Class SilaDataAccess
     Inherits PrivaFen.MainLibalary.EvnolorLibalary
 
     ' This guard installs the process-wide failure hook only once.
@@ -16,11 +16,10 @@ Partial Public Class VelratoDataAccess
     Private ReadOnly LegacyInsertSchemaCache As New Dictionary(Of String, DataTable)(StringComparer.Ordinal)
     Private ReadOnly LegacyInsertSchemaCacheGate As New Object()
     Private ReadOnly LegacyUpdateCommandCache As New Dictionary(Of String, System.Data.SqlClient.SqlCommand)(StringComparer.Ordinal)
+    ''' <summary>
+    ''' Every read and write of LegacyUpdateCommandCache happens under this lock.
+    ''' </summary>
     Private ReadOnly LegacyUpdateCommandCacheGate As New Object()
-    Private _invoiceJournalBatch As List(Of InvoiceJournalFields)
-    Private _invoiceJournalRoles As List(Of InvoiceJournalLegRole)
-    Private _invoiceJournalPairKeys As List(Of Long)
-    Private _invoiceJournalCostStores As List(Of Long)
     ''' <summary>
     ''' When the schema is not ready, the query still returns the VelratoExisting column, with the
     ''' value 0.
@@ -92,7 +91,7 @@ Partial Public Class VelratoDataAccess
         Return Task.Run(Function()
                             ' A fresh instance per task keeps this instance's connection off the
                             ' pool thread.
-                            Dim worker = New VelratoDataAccess()
+                            Dim worker = New SilaDataAccess()
                             Dim previousCulture = System.Globalization.CultureInfo.CurrentCulture
                             Dim previousUiCulture = System.Globalization.CultureInfo.CurrentUICulture
                             Try
@@ -153,7 +152,7 @@ Partial Public Class VelratoDataAccess
         Dim culture = CType(System.Globalization.CultureInfo.CurrentCulture.Clone(), System.Globalization.CultureInfo)
         Dim uiCulture = CType(System.Globalization.CultureInfo.CurrentUICulture.Clone(), System.Globalization.CultureInfo)
         Return Task.Run(Function()
-                            Dim worker = New VelratoDataAccess()
+                            Dim worker = New SilaDataAccess()
                             Dim previousCulture = System.Globalization.CultureInfo.CurrentCulture
                             Dim previousUiCulture = System.Globalization.CultureInfo.CurrentUICulture
                             Try
@@ -306,10 +305,10 @@ Partial Public Class VelratoDataAccess
             ' THROW re-raises the original error, so the caller's Catch rolls back the whole
             ' transaction.
             firstTail.Append("END TRY BEGIN CATCH THROW; END CATCH; END;")
-            VelratoInvoiceDocumentPostingService.AssertInvoiceMutationAllowedWithTail(
+            SilaInvoiceDocumentPostingService.AssertInvoiceMutationAllowedWithTail(
                 connection, transaction, invoice, sheet, firstTail.ToString(), firstTailParameters, True, True)
         Else
-            VelratoInvoiceDocumentPostingService.AssertInvoiceMutationAllowedWithTail(connection, transaction, invoice, sheet, Nothing, Nothing, True, True)
+            SilaInvoiceDocumentPostingService.AssertInvoiceMutationAllowedWithTail(connection, transaction, invoice, sheet, Nothing, Nothing, True, True)
         End If
         ' Later chunks start after the tail and take 128 statements each. Parameter names use the
         ' overall index, so the second chunk binds @mutation128 to @mutation255.
@@ -370,7 +369,7 @@ Partial Public Class VelratoDataAccess
         Dim culture = CType(System.Globalization.CultureInfo.CurrentCulture.Clone(), System.Globalization.CultureInfo)
         Dim uiCulture = CType(System.Globalization.CultureInfo.CurrentUICulture.Clone(), System.Globalization.CultureInfo)
         Return Task.Run(Function()
-                            Dim worker = New VelratoDataAccess()
+                            Dim worker = New SilaDataAccess()
                             Dim previousCulture = System.Globalization.CultureInfo.CurrentCulture
                             Dim previousUiCulture = System.Globalization.CultureInfo.CurrentUICulture
                             Try
@@ -438,7 +437,7 @@ Partial Public Class VelratoDataAccess
         Dim culture = CType(System.Globalization.CultureInfo.CurrentCulture.Clone(), System.Globalization.CultureInfo)
         Dim uiCulture = CType(System.Globalization.CultureInfo.CurrentUICulture.Clone(), System.Globalization.CultureInfo)
         Return Task.Run(Function()
-                            Dim worker = New VelratoDataAccess()
+                            Dim worker = New SilaDataAccess()
                             Dim previousCulture = System.Globalization.CultureInfo.CurrentCulture
                             Dim previousUiCulture = System.Globalization.CultureInfo.CurrentUICulture
                             Try
@@ -471,7 +470,7 @@ Partial Public Class VelratoDataAccess
         For Each tableName In distinctTableNames
             Dim resolvedTableName = tableName
             tasks.Add(Task.Run(Sub()
-                                     Dim worker = New VelratoDataAccess()
+                                     Dim worker = New SilaDataAccess()
                                      Dim previousCulture = CultureInfo.CurrentCulture
                                      Dim previousUiCulture = CultureInfo.CurrentUICulture
                                      Try

@@ -45,7 +45,7 @@ Friend NotInheritable Class VelratoFinalAccountsLegacyProjection
         End Select
     End Sub
 
-    Friend Shared Function Build(scope As SilaFinalAccountsScope, rows As Dictionary(Of SilaFinalAccountsRead, DataTable), _OBJ As VelratoDataAccess) As SilaFinalAccountsResult
+    Friend Shared Function Build(scope As SilaFinalAccountsScope, rows As Dictionary(Of SilaFinalAccountsRead, DataTable), _OBJ As SilaDataAccess) As SilaFinalAccountsResult
         Dim Ds As New DataSet
         Dim accountSettings As DataRow = scope.AccountSettings
         Dim ChartType = scope.ChartType

@@ -19,7 +19,7 @@ Friend NotInheritable Class VelratoFinalAccountsService
             Throw New ArgumentNullException(NameOf(scope))
         End If
 
-        Dim _OBJ As New VelratoDataAccess()
+        Dim _OBJ As New SilaDataAccess()
         Dim queries = BuildQueries(scope, _OBJ)
 
         Using ds = VelratoReadOnlyDataLoader.ExecuteDataSetBatchWithConnection(
@@ -41,7 +41,7 @@ Friend NotInheritable Class VelratoFinalAccountsService
         End Using
     End Function
 
-    Private Shared Function BuildQueries(scope As SilaFinalAccountsScope, _OBJ As VelratoDataAccess) As List(Of KeyValuePair(Of SilaFinalAccountsRead, String))
+    Private Shared Function BuildQueries(scope As SilaFinalAccountsScope, _OBJ As SilaDataAccess) As List(Of KeyValuePair(Of SilaFinalAccountsRead, String))
         Dim queries As New List(Of KeyValuePair(Of SilaFinalAccountsRead, String))()
         ' The order of calls to AddQuery sets the result-set order read back in
         ' LoadWithMeasurement.

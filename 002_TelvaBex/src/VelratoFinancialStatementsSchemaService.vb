@@ -44,7 +44,7 @@ Public NotInheritable Class VelratoFinancialStatementsSchemaService
             ' The original argument is passed, not the resolved string, so the closing service
             ' resolves its own connection. A non-empty message from it is returned as this
             ' method's result.
-            Dim closingMessage = VelratoFiscalYearClosingService.EnsureSchema(connectionString)
+            Dim closingMessage = SilaFiscalYearClosingService.EnsureSchema(connectionString)
             If closingMessage <> "" Then Return closingMessage
             Return ""
         Catch ex As Exception

@@ -1,7 +1,5 @@
-Partial Public NotInheritable Class VelratoFinancialStatementsService
+Partial Public NotInheritable Class SilaFinancialStatementsService
 
-    Private Const PriorUnclosedLineCode As String = "EQUITY_PRIOR_UNCLOSED"
-    Private Const PriorUnclosedCaption As String = "أرباح (خسائر) سنوات سابقة غير مقفلة"
 
     Private Shared Function BuildPerformance(result As SilaFinancialStatementPackageResult,
                                              request As SilaFinancialStatementRequest,

@@ -1,7 +1,7 @@
 Imports System.Data
 Imports System.Data.SqlClient
 
-Partial Public NotInheritable Class VelratoFinancialStatementsService
+Partial Public NotInheritable Class SilaFinancialStatementsService
     Private Shared Function BuildEquityPeriod(connectionString As String, fromDate As Date, toDate As Date, comparative As Boolean, accounts As Dictionary(Of Long, AccountInfo), mappings As Dictionary(Of Long, MapInfo), resolvedCache As Dictionary(Of Long, ResolvedMap), figures As Dictionary(Of Long, AccountFigures), profit As Decimal, oci As Decimal, expectedClosing As EquityValues, scope As SilaFinancialBranchReadScope, priorUnclosedProfit As Decimal) As EquityPeriodResult
         Dim result As New EquityPeriodResult()
         ' Profit not yet closed into equity from earlier periods is counted as opening retained

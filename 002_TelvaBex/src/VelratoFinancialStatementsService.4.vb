@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 
-Partial Public NotInheritable Class VelratoFinancialStatementsService
+Partial Public NotInheritable Class SilaFinancialStatementsService
     Private Shared Function BuildExternalCash(sourceConnection As String, mappingConnection As String, fromDate As Date, toDate As Date) As CashBuild
         Dim result As New CashBuild()
         Dim accounts = LoadAccounts(sourceConnection)

@@ -3,7 +3,7 @@ Imports System.Globalization
 Imports System.Security.Cryptography
 Imports System.Text
 
-Partial Public NotInheritable Class VelratoFinancialStatementsService
+Partial Public NotInheritable Class SilaFinancialStatementsService
 
     Private Shared Function EquityFromSnapshot(lines As DataTable, movement As String, periodRole As String) As EquityValues
         Dim result As New EquityValues()

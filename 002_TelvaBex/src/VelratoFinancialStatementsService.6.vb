@@ -1,7 +1,7 @@
 Imports System.Collections.Generic
 Imports System.Data.SqlClient
 
-Partial Public NotInheritable Class VelratoFinancialStatementsService
+Partial Public NotInheritable Class SilaFinancialStatementsService
 
     Partial Private Class UnconfirmedMappingGroup
         Private _StatementCode As String

@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 
-Partial Public NotInheritable Class VelratoFinancialStatementsService
+Partial Public NotInheritable Class SilaFinancialStatementsService
 
     Private Shared Sub ApplyImportedComparative(target As SilaFinancialStatementPackageResult, snapshot As ImportedComparativeSnapshot, targetScale As Decimal)
 

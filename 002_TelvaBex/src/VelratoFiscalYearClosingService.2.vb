@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports System.Globalization
 Imports System.Text
 
-Partial Public NotInheritable Class VelratoFiscalYearClosingService
+Partial Public NotInheritable Class SilaFiscalYearClosingService
 
     ''' <summary>
     ''' Adds the BRANCHES step from rows tagged by Kind. If a branch_db row is present, all

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.Text
 
-Partial Public NotInheritable Class VelratoFiscalYearClosingService
+Partial Public NotInheritable Class SilaFiscalYearClosingService
 
 #Region "Analysis Helpers"
 

@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 
-Partial Public NotInheritable Class VelratoFiscalYearClosingService
+Partial Public NotInheritable Class SilaFiscalYearClosingService
 
     ''' <summary>
     ''' Undoes archive registration on a best-effort basis; every error is swallowed, so a failed
@@ -128,7 +128,7 @@ Partial Public NotInheritable Class VelratoFiscalYearClosingService
     Private Shared Sub EnsureCompanyRegistry()
         ' In online mode nothing is created; the probe query only throws if the registry table is
         ' missing.
-        If VelratoCloudRuntime.IsOnline Then
+        If SilaCloudRuntime.IsOnline Then
             Using cn As New SqlConnection(BuildCentralConnectionString())
                 cn.Open()
                 Using cmd As New SqlCommand("SELECT TOP(1) DatabaseName FROM dbo.TblCompanyFinancialYearRegistry", cn)
@@ -297,7 +297,7 @@ Partial Public NotInheritable Class VelratoFiscalYearClosingService
     End Function
     Private Shared Function BuildCentralConnectionString() As String
         ' In online mode the configured central connection string is used exactly as given.
-        If VelratoCloudRuntime.IsOnline Then Return VelratoConnectionSettings.CnServer
+        If SilaCloudRuntime.IsOnline Then Return VelratoConnectionSettings.CnServer
 
         Dim builder As New SqlConnectionStringBuilder With {
             .DataSource = VelratoConnectionSettings.server_name,

@@ -1,16 +1,9 @@
 Imports System.Data.SqlClient
 Imports System.Globalization
 
-Partial Public NotInheritable Class VelratoFiscalYearClosingService
+Partial Public NotInheritable Class SilaFiscalYearClosingService
 
-    Friend Const BranchesStepName As String = "الفروع والأجهزة دون اتصال"
-    Friend Const BranchDatabaseLine As String = "هذه قاعدة فرع. إقفال السنة وترحيلها يكون في الشركة."
 
-    ''' <summary>
-    ''' Shared by the trial balance and stock checks. A difference of 0.0004 passes, while 0.001
-    ''' fails.
-    ''' </summary>
-    Private Const Tolerance As Decimal = 0.0005D
 
     ''' <summary>
     ''' Builds the readiness report one step at a time. Any exception, including the null-request
@@ -139,7 +132,7 @@ Partial Public NotInheritable Class VelratoFiscalYearClosingService
                 ' If() evaluates only the chosen branch, so ValidateTarheelReady runs only when
                 ' the fingerprint still matches.
                 Dim check = If(unchanged,
-                               VelratoFinancialStatementsService.ValidateTarheelReady(request.PeriodID),
+                               SilaFinancialStatementsService.ValidateTarheelReady(request.PeriodID),
                                SilaFinancialOperationResult.Fail(
                                    "تغيرت القيود بعد الاعتماد. أنشئ واعتمد إصداراً جديداً من شاشة القوائم المالية."))
                 AddStep(result, "APPROVED", "القوائم المالية المعتمدة", unchanged AndAlso check.Success,

@@ -88,13 +88,13 @@ Public NotInheritable Class VelratoHospitalShiftGuard
         ' allowed.
         If storedShiftID <= 0 Then Return True
         ' If the shift state cannot be checked, editing is refused rather than allowed.
-        If Not VelratoShiftService.ShiftModuleAvailable() Then
+        If Not SilaShiftService.ShiftModuleAvailable() Then
             blockMessage = "تعذر التحقق من وردية هذا المستند. افحص ترقية الورديات والاتصال بقاعدة البيانات قبل التعديل."
             Return False
         End If
-        If VelratoShiftService.IsShiftOpen(storedShiftID) Then Return True
+        If SilaShiftService.IsShiftOpen(storedShiftID) Then Return True
 
-        Dim shiftNo As String = VelratoShiftService.GetShiftNo(storedShiftID)
+        Dim shiftNo As String = SilaShiftService.GetShiftNo(storedShiftID)
         ' documentDescription must not be Nothing, because it is trimmed here. When the shift has
         ' no number, the shift ID is shown instead.
         blockMessage = "هذا المستند منسوب إلى وردية مقفلة" &
@@ -107,8 +107,8 @@ Public NotInheritable Class VelratoHospitalShiftGuard
 
     Public Shared Function PrepareNewFinancialShift(owner As IWin32Window, shiftControl As DevExpress.XtraEditors.LabelControl) As Boolean
         ' Without the shift module, saving goes ahead with no shift preparation.
-        If Not VelratoShiftService.ShiftModuleAvailable() Then Return True
-        Return VelratoShiftService.PrepareFinancialShift(owner, shiftControl)
+        If Not SilaShiftService.ShiftModuleAvailable() Then Return True
+        Return SilaShiftService.PrepareFinancialShift(owner, shiftControl)
     End Function
 
     Public Shared Sub FillShiftFilterCombo(combo As DevExpress.XtraEditors.ComboBoxEdit, requiredTableName As String)
@@ -121,9 +121,9 @@ Public NotInheritable Class VelratoHospitalShiftGuard
         shiftNames.Add("الـكــــل")
         Dim schemaReady As Boolean = False
 
-        If VelratoShiftService.ShiftModuleAvailable() Then
+        If SilaShiftService.ShiftModuleAvailable() Then
             Try
-                VelratoShiftService.EnsureShiftSchema()
+                SilaShiftService.EnsureShiftSchema()
                 schemaReady = ShiftColumnExists(requiredTableName)
                 If Not schemaReady Then Throw New InvalidOperationException("hospital shift column is missing")
 

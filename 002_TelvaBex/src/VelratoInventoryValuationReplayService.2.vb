@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 
-Partial Public NotInheritable Class VelratoInventoryValuationReplayService
+Partial Public NotInheritable Class SilaInventoryValuationReplayService
 
     Private Shared Function RevalueMaterialNet(ByVal rawRows As List(Of DataRow), ByVal output As DataRow, ByVal grossCosts As Dictionary(Of Long, Decimal), ByVal currencyTotals As Dictionary(Of Long, Decimal), ByVal result As VelratoInventoryValuationPreview) As Dictionary(Of Long, Decimal)
         Dim sarf As Decimal = N(output, "HeaderRate")

@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 
-Partial Public NotInheritable Class VelratoInventoryValuationReplayService
+Partial Public NotInheritable Class SilaInventoryValuationReplayService
 
     Private Shared Sub ApplyJournal(con As SqlConnection, tx As SqlTransaction, plan As VelratoInventoryValuationJournalChange)
         ' With no legs the method returns here, so new expense and cost lines are not inserted and
@@ -61,7 +61,7 @@ Partial Public NotInheritable Class VelratoInventoryValuationReplayService
         ' Runs after every update and insert so tagging, validation and refresh see the final set
         ' of lines.
         SilaDimensionTags.ApplyInvoiceDimensions(con, tx, plan.Invoice, plan.Sheet, False, True)
-        VelratoInvoiceDocumentPostingService.ValidateJournal(con, tx, plan.Qaid)
+        SilaInvoiceDocumentPostingService.ValidateJournal(con, tx, plan.Qaid)
         SilaInventoryAtomicOperations.RefreshJournal(plan.Qaid, con, tx)
     End Sub
 

@@ -1,4 +1,4 @@
-Partial Public NotInheritable Class VelratoInventoryValuationReplayService
+Partial Public NotInheritable Class SilaInventoryValuationReplayService
     Private NotInheritable Class FrozenHistory
         Public ClosedThrough As Date = Date.MinValue
         Public YearStart As Date = Date.MinValue

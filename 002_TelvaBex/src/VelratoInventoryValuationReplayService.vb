@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.IO
 
-Partial Public NotInheritable Class VelratoInventoryValuationReplayService
+Partial Public NotInheritable Class SilaInventoryValuationReplayService
     Public Const LockedJournalRewriteSuffix As String = "|VelratoLockedJournalRewrite"
     Private Shared ScopeMode As String = "Scoped"
     Private Shared ReadOnly KeptJournalsByTransaction As New System.Runtime.CompilerServices.ConditionalWeakTable(Of SqlTransaction, HashSet(Of String))()
@@ -30,7 +30,7 @@ Partial Public NotInheritable Class VelratoInventoryValuationReplayService
                                  PreviewEffectiveWithin(con, tx, invoice, sheet, False, costAsLastPurchase, False),
                                  PreviewDecisionWithin(con, tx, invoice, sheet, proposedApproved, costAsLastPurchase))
                 If effective Then
-                    VelratoInvoiceDocumentPostingService.AuthorizeEffectiveWithdrawalPreviewWithin(con, tx, invoice, sheet, result)
+                    SilaInvoiceDocumentPostingService.AuthorizeEffectiveWithdrawalPreviewWithin(con, tx, invoice, sheet, result)
                     ' Throwing before Commit lets the Using block dispose the uncommitted
                     ' transaction, which rolls back everything done inside it.
                     If Not result.EffectiveCalculationComplete OrElse result.ReviewIssues.Count <> 0 OrElse result.NegativeBalances.Rows.Count <> 0 Then Throw New InvalidOperationException("سحب الأثر غير مكتمل؛ بقيت المسودة وآثارها محفوظة للمراجعة.")
@@ -236,7 +236,7 @@ Partial Public NotInheritable Class VelratoInventoryValuationReplayService
     Public Shared Function Apply(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, approved As Boolean,
                                  costAsLastPurchase As Boolean, userID As Long,
                                  Optional allowLockedJournalRewrite As Boolean = False) As VelratoInventoryValuationPreview
-        VelratoInvoiceDocumentPostingService.AssertManufacturingSourceRevisionRequired(con, tx, invoice, sheet)
+        SilaInvoiceDocumentPostingService.AssertManufacturingSourceRevisionRequired(con, tx, invoice, sheet)
         VelratoValuationProgress.BeginStage("جارٍ حساب أثر التصنيع على الحركات اللاحقة…", 0)
         ' The preview is rebuilt inside the caller's transaction rather than taken from the
         ' earlier preview, so the applied values reflect the current data.

@@ -126,7 +126,7 @@ Public NotInheritable Class VelratoInvoiceDocumentLifecycleService
         If head.Count <> 1 Then Throw New InvalidOperationException("المستند غير موجود أو لا يخص دفتر بيع أو مردود أو مشتريات أو تصنيع.")
         ' A Nothing snapshot skips the check. Otherwise the current snapshot must match exactly
         ' (ordinal comparison) or the change is refused.
-        If expectedSnapshot IsNot Nothing AndAlso Not String.Equals(expectedSnapshot, VelratoInvoiceDocumentPostingService.CaptureSnapshot(con, tx, invoice, sheet, CInt(Number(head(0), "DocumentFormType")), True), StringComparison.Ordinal) Then
+        If expectedSnapshot IsNot Nothing AndAlso Not String.Equals(expectedSnapshot, SilaInvoiceDocumentPostingService.CaptureSnapshot(con, tx, invoice, sheet, CInt(Number(head(0), "DocumentFormType")), True), StringComparison.Ordinal) Then
             Throw New DBConcurrencyException("تغير المستند في جلسة أخرى؛ أعد تحميله قبل الحذف أو الاسترجاع.")
         End If
         If suspendOnly Then
@@ -146,7 +146,7 @@ Public NotInheritable Class VelratoInvoiceDocumentLifecycleService
         ' Form-type 14 documents with an accepted effective-movement link are handled entirely by
         ' the posting service. Its result is returned instead of Nothing.
         If CInt(Number(head(0), "DocumentFormType")) = 14 AndAlso CInt(ScalarEffectiveOrigin(con, tx, invoice, sheet)) <> 0 Then
-            Return VelratoInvoiceDocumentPostingService.ChangeEffectiveLifecycleNativeWithin(con, tx, invoice, sheet, userID, restore, stamp, expectedSnapshot, revaluationPreviewToken, beforeCommit)
+            Return SilaInvoiceDocumentPostingService.ChangeEffectiveLifecycleNativeWithin(con, tx, invoice, sheet, userID, restore, stamp, expectedSnapshot, revaluationPreviewToken, beforeCommit)
         End If
         Dim qaidID = CLng(Number(head(0), "QaidID"))
         If qaidID > 0 Then
@@ -168,23 +168,23 @@ Public NotInheritable Class VelratoInvoiceDocumentLifecycleService
         ' Item/store pairs are read and locked before the writes, so the stock refresh covers
         ' every pair the document touched.
         Dim affected = Read(con, tx, "SELECT DISTINCT ItemID,StoreID FROM dbo.TblFatoraHaraka WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@invoice AND DocumentType=@sheet ORDER BY ItemID,StoreID", invoice, sheet)
-        Dim manufacturingMode = CInt(Number(head(0), "DocumentFormType")) = 14 AndAlso VelratoManufacturingBatchService.IsAvailable(con, tx)
+        Dim manufacturingMode = CInt(Number(head(0), "DocumentFormType")) = 14 AndAlso SilaManufacturingBatchService.IsAvailable(con, tx)
         ' Before-image for the operation record written at the end of the batch scope.
-        Dim manufacturingBeforeSnapshot = If(manufacturingMode, VelratoInvoiceDocumentPostingService.CaptureSnapshot(con, tx, invoice, sheet, 14, True), Nothing)
+        Dim manufacturingBeforeSnapshot = If(manufacturingMode, SilaInvoiceDocumentPostingService.CaptureSnapshot(con, tx, invoice, sheet, 14, True), Nothing)
         ' Using accepts a Nothing resource and then skips disposal, so the batch writer scope
         ' exists only in manufacturing mode.
-        Using If(manufacturingMode, VelratoManufacturingBatchService.EnterBatchWriter(con, tx), Nothing)
+        Using If(manufacturingMode, SilaManufacturingBatchService.EnterBatchWriter(con, tx), Nothing)
             If manufacturingMode AndAlso Not restore AndAlso Number(head(0), "DocumentWait") <> 1D Then
-                VelratoInvoiceDocumentPostingService.AssertNoConsumedJournalSource(con, tx, invoice, sheet, qaidID)
-                VelratoInventoryValuationReplayService.ValidatePreview(
+                SilaInvoiceDocumentPostingService.AssertNoConsumedJournalSource(con, tx, invoice, sheet, qaidID)
+                SilaInventoryValuationReplayService.ValidatePreview(
                     con, tx, invoice, sheet, revaluationPreviewToken)
                 Dim mfgSettings = Read(con, tx,
                      "SELECT TOP(1) ISNULL(CostAsSarShra,0) AS CostAsSarShra FROM dbo.TblProgSetting",
                      invoice, sheet)
-                VelratoInventoryValuationReplayService.Apply(
+                SilaInventoryValuationReplayService.Apply(
                     con, tx, invoice, sheet, False,
                     mfgSettings.Rows.Count > 0 AndAlso Number(mfgSettings.Rows(0), "CostAsSarShra") <> 0D,
-                    userID, VelratoInventoryValuationReplayService.TokenAllowsLockedRewrite(
+                    userID, SilaInventoryValuationReplayService.TokenAllowsLockedRewrite(
                         revaluationPreviewToken))
             End If
             If restore Then
@@ -200,10 +200,10 @@ Public NotInheritable Class VelratoInvoiceDocumentLifecycleService
             Else
                 Execute(con, tx, "UPDATE dbo.TblFatora SET Del=1,DeleteUser=@user,DeleteDate=@date,DeleteTime=@time WHERE FatoraID=@invoice AND DocumentType=@sheet; UPDATE dbo.TblQaid SET Del=1 WHERE QaidID=@qaid AND DocumentID=@invoice AND DocumentType=@sheet; UPDATE dbo.TblQaidNo SET Del=1,DeleteUser=@user,DeleteDate=@date,DeleteTime=@time WHERE QaidID=@qaid AND DocumentID=@invoice AND DocumentType=@sheet; UPDATE dbo.TblFatoraCostSource SET Del=1 WHERE FatoraID=@invoice AND DocumentType=@sheet;", invoice, sheet, qaidID, userID, stamp)
             End If
-            If manufacturingMode Then VelratoManufacturingBatchService.SetDemandState(con, tx, invoice, sheet, False, Not restore)
+            If manufacturingMode Then SilaManufacturingBatchService.SetDemandState(con, tx, invoice, sheet, False, Not restore)
             ' The marble flag column may be absent, in which case no accrual is cancelled.
             If head(0).Table.Columns.Contains("HasMarbleDetails") AndAlso Number(head(0), "HasMarbleDetails") = 1D Then
-                Dim marbleSvc = New VelratoMarbleFactoryService(con.ConnectionString, userID, New System.Action(Sub()
+                Dim marbleSvc = New SilaMarbleFactoryService(con.ConnectionString, userID, New System.Action(Sub()
                                                                                                         End Sub))
                 marbleSvc.CancelAccrual(con, tx, invoice, sheet)
             End If
@@ -226,7 +226,7 @@ Public NotInheritable Class VelratoInvoiceDocumentLifecycleService
                     ' Once the document is withdrawn, an item left with no cost source has its
                     ' manufacturing cost cleared.
                     If Not costResult.HasCostSource Then
-                        VelratoInvoiceDocumentPostingService.ClearWithdrawnManufacturingCost(
+                        SilaInvoiceDocumentPostingService.ClearWithdrawnManufacturingCost(
                             con, tx, invoice, sheet, itemID)
                     End If
                 Next
@@ -239,7 +239,7 @@ Public NotInheritable Class VelratoInvoiceDocumentLifecycleService
                 If Number(a, "TreeID") <= 0 Then Throw New InvalidOperationException("أحد حسابات قيد المستند غير صحيح؛ لم تتغير البيانات.")
                 SilaInventoryAtomicOperations.RefreshAccount(CLng(Number(a, "TreeID")), con, tx)
             Next
-            If manufacturingMode Then VelratoInvoiceDocumentPostingService.RecordManufacturingOperation(con, tx, invoice, sheet, If(restore, "استعادة التصنيع كمسودة", "حذف التصنيع"), manufacturingBeforeSnapshot, VelratoInvoiceDocumentPostingService.CaptureSnapshot(con, tx, invoice, sheet, 14, True))
+            If manufacturingMode Then SilaInvoiceDocumentPostingService.RecordManufacturingOperation(con, tx, invoice, sheet, If(restore, "استعادة التصنيع كمسودة", "حذف التصنيع"), manufacturingBeforeSnapshot, SilaInvoiceDocumentPostingService.CaptureSnapshot(con, tx, invoice, sheet, 14, True))
         End Using
         ' Runs inside the transaction after every write. An exception here rolls the change back
         ' in the connection-string overloads.

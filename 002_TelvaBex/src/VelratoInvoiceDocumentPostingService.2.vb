@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 
-Public Partial NotInheritable Class VelratoInvoiceDocumentPostingService
+Public Partial NotInheritable Class SilaInvoiceDocumentPostingService
 
     Private Shared Sub AssertEffectiveNativeProtection(
         ByVal con As SqlConnection,
@@ -173,7 +173,7 @@ Public Partial NotInheritable Class VelratoInvoiceDocumentPostingService
         ByVal header As DataRow,
         ByVal request As SilaInvoicePostingRequest)
         Dim savedBatch As VelratoManufacturingBatchDocument =
-            VelratoManufacturingBatchService.Load(
+            SilaManufacturingBatchService.Load(
                 con, tx, request.FatoraID, request.SheetID, True)
         Dim waiting As Boolean =
             Number(header, "DocumentWait") = 1D

@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports System.Globalization
 Imports System.Text
 
-Partial Public NotInheritable Class VelratoInvoiceDocumentPostingService
+Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
     Private Shared Function CaptureRevisionEnvironment(
             ByVal con As SqlConnection,
             ByVal tx As SqlTransaction,
@@ -375,7 +375,7 @@ Partial Public NotInheritable Class VelratoInvoiceDocumentPostingService
             "@revision", revision, "@actor", actor)
         For Each row As DataRow In zero.Rows
             ' Only the first row of the template is imported.
-            rows.ImportRow(VelratoItemJardMemoService.BuildZeroCountMovementTemplate(
+            rows.ImportRow(SilaItemJardMemoService.BuildZeroCountMovementTemplate(
                 con, tx, CLng(row(0))).Rows(0))
         Next
     End Sub

@@ -1,4 +1,4 @@
-Partial Public NotInheritable Class VelratoInvoiceDocumentPostingService
+Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
     Friend Shared Function SaveManufacturingWithin(connection As SqlClient.SqlConnection, transaction As SqlClient.SqlTransaction, request As SilaInvoicePostingRequest) As VelratoInvoicePostingResult
         ' Works only inside the caller's open transaction on the same connection. This method
         ' never commits.
@@ -15,14 +15,14 @@ Partial Public NotInheritable Class VelratoInvoiceDocumentPostingService
             ' unapprove is refused.
             If Number(header, "DocumentWait") <> CDec(request.ExpectedDocumentWait) Then Throw New InvalidOperationException("تغيرت حالة المستند؛ أعد تحميله قبل الحفظ.")
             AssertSnapshot(connection, transaction, request.FatoraID, request.SheetID, request.FormType, request.ExpectedDocumentSnapshot)
-            manufacturingWriter = VelratoManufacturingBatchService.EnterBatchWriter(connection, transaction)
+            manufacturingWriter = SilaManufacturingBatchService.EnterBatchWriter(connection, transaction)
             ' The preview token is checked whenever the current or requested state is approved
             ' (DocumentWait 0).
-            If request.DocumentWait = 0 OrElse request.ExpectedDocumentWait = 0 Then VelratoInventoryValuationReplayService.ValidatePreview(connection, transaction, request.FatoraID, request.SheetID, request.RevaluationPreviewToken)
+            If request.DocumentWait = 0 OrElse request.ExpectedDocumentWait = 0 Then SilaInventoryValuationReplayService.ValidatePreview(connection, transaction, request.FatoraID, request.SheetID, request.RevaluationPreviewToken)
             ' A draft-to-approved save whose preview needs source review is recorded for review
             ' and returned as a draft instead of being approved.
             If request.DocumentWait = 0 AndAlso request.ExpectedDocumentWait = 1 Then
-                Dim draftPreview As VelratoInventoryValuationPreview = VelratoInventoryValuationReplayService.PreviewDecisionWithin(connection, transaction, request.FatoraID, request.SheetID, True, request.CostAsLastPurchase)
+                Dim draftPreview As VelratoInventoryValuationPreview = SilaInventoryValuationReplayService.PreviewDecisionWithin(connection, transaction, request.FatoraID, request.SheetID, True, request.CostAsLastPurchase)
                 If draftPreview.NeedsSourceReview Then
                     Return RecordSavedManufacturingReviewWithin(connection, transaction, header, request, draftPreview, Nothing)
                 End If
@@ -30,10 +30,10 @@ Partial Public NotInheritable Class VelratoInvoiceDocumentPostingService
             If request.DocumentWait = 0 Then AssertApprovedBatchUnchanged(connection, transaction, header, request)
             ' Approved-to-approved saves apply the revaluation and skip the ordinary save. The
             ' header is read again so the result below takes its values from the row after Apply.
-            If request.ExpectedDocumentWait = 0 AndAlso request.DocumentWait = 0 Then VelratoManufacturingDemandService.ValidateReservedSources(connection, transaction, request.FatoraID, request.SheetID, False) : VelratoInventoryValuationReplayService.Apply(connection, transaction, request.FatoraID, request.SheetID, True, request.CostAsLastPurchase, VelratoWorkspaceAuthorizationService.CurrentUserNumber(), VelratoInventoryValuationReplayService.TokenAllowsLockedRewrite(request.RevaluationPreviewToken)) : header = Query(connection, transaction, "SELECT * FROM dbo.TblFatora WHERE FatoraID=@invoice AND DocumentType=@sheet", "@invoice", request.FatoraID, "@sheet", request.SheetID).Rows(0)
+            If request.ExpectedDocumentWait = 0 AndAlso request.DocumentWait = 0 Then VelratoManufacturingDemandService.ValidateReservedSources(connection, transaction, request.FatoraID, request.SheetID, False) : SilaInventoryValuationReplayService.Apply(connection, transaction, request.FatoraID, request.SheetID, True, request.CostAsLastPurchase, VelratoWorkspaceAuthorizationService.CurrentUserNumber(), SilaInventoryValuationReplayService.TokenAllowsLockedRewrite(request.RevaluationPreviewToken)) : header = Query(connection, transaction, "SELECT * FROM dbo.TblFatora WHERE FatoraID=@invoice AND DocumentType=@sheet", "@invoice", request.FatoraID, "@sheet", request.SheetID).Rows(0)
             ' OutputCurrencyTotal is the base total divided by CurrSarf. For example, 1000 at a
             ' rate of 4 gives 250.
-            If request.ExpectedDocumentWait = 0 AndAlso request.DocumentWait = 0 Then Dim batch = VelratoManufacturingBatchService.Load(connection, transaction, request.FatoraID, request.SheetID, True) : result.ManufacturingOutputs = batch.Outputs : result.QaidID = CLng(Number(header, "QaidID")) : result.PreservedApprovedState = True : result.OutputBaseTotal = batch.Outputs.Sum(Function(o) o.InventoryCostTotal) : result.ExpenseBaseTotal = batch.Outputs.Sum(Function(o) o.ExpenseAllocated) : result.OutputCurrencyTotal = Money(result.OutputBaseTotal / Number(header, "CurrSarf")) : result.BaseTotal = Number(header, "FatoraTotal") : result.BaseDiscount = Number(header, "FatoraAlkhasm") : result.BaseNet = Number(header, "FatoraAlsafy") : result.AccountID = CLng(Number(header, "TreeID")) : result.AccountCurrencyID = CLng(Number(header, "CurrID")) : result.AccountBalance = SilaInventoryAtomicOperations.ReadAccountBalance(result.AccountID, result.AccountCurrencyID, request.BaseCurrencyID, connection, transaction) : result.DocumentSnapshot = CaptureSnapshot(connection, transaction, request.FatoraID, request.SheetID, 14, True) : RecordManufacturingOperation(connection, transaction, request.FatoraID, request.SheetID, "إعادة احتساب التصنيع", request.ExpectedDocumentSnapshot, result.DocumentSnapshot) : Return result
+            If request.ExpectedDocumentWait = 0 AndAlso request.DocumentWait = 0 Then Dim batch = SilaManufacturingBatchService.Load(connection, transaction, request.FatoraID, request.SheetID, True) : result.ManufacturingOutputs = batch.Outputs : result.QaidID = CLng(Number(header, "QaidID")) : result.PreservedApprovedState = True : result.OutputBaseTotal = batch.Outputs.Sum(Function(o) o.InventoryCostTotal) : result.ExpenseBaseTotal = batch.Outputs.Sum(Function(o) o.ExpenseAllocated) : result.OutputCurrencyTotal = Money(result.OutputBaseTotal / Number(header, "CurrSarf")) : result.BaseTotal = Number(header, "FatoraTotal") : result.BaseDiscount = Number(header, "FatoraAlkhasm") : result.BaseNet = Number(header, "FatoraAlsafy") : result.AccountID = CLng(Number(header, "TreeID")) : result.AccountCurrencyID = CLng(Number(header, "CurrID")) : result.AccountBalance = SilaInventoryAtomicOperations.ReadAccountBalance(result.AccountID, result.AccountCurrencyID, request.BaseCurrencyID, connection, transaction) : result.DocumentSnapshot = CaptureSnapshot(connection, transaction, request.FatoraID, request.SheetID, 14, True) : RecordManufacturingOperation(connection, transaction, request.FatoraID, request.SheetID, "إعادة احتساب التصنيع", request.ExpectedDocumentSnapshot, result.DocumentSnapshot) : Return result
             ' Every other state transition goes through the ordinary save.
             SaveOrdinaryWithin(connection, transaction, request, header, True, result, Nothing) : Return result
         Finally
@@ -71,7 +71,7 @@ Partial Public NotInheritable Class VelratoInvoiceDocumentPostingService
                     ' ones, so it only moves the document to draft. With ExpectedDocumentWait
                     ' still 0 it validates the caller's preview token and goes through the
                     ' ordinary save.
-                    Dim approvedBatch = VelratoManufacturingBatchService.Load(connection, transaction, request.FatoraID, request.SheetID, True)
+                    Dim approvedBatch = SilaManufacturingBatchService.Load(connection, transaction, request.FatoraID, request.SheetID, True)
                     Dim unapproveRequest = CopyApprovedEditRequest(request, approvedBatch.Outputs, approvedBatch.AllocationMode, approvedBatch.DiscountPercent, approvedBatch.WorkOrderLoading, request.RevaluationPreviewToken)
                     unapproveRequest.DocumentWait = 1
                     Dim approvedState = SaveManufacturingWithin(connection, transaction, unapproveRequest)
@@ -79,8 +79,8 @@ Partial Public NotInheritable Class VelratoInvoiceDocumentPostingService
                     ' The callback receives the snapshot of the just-unapproved draft and runs in
                     ' this same transaction.
                     Dim draftBatch = If(draftEdit Is Nothing,
-                        VelratoManufacturingBatchService.Load(connection, transaction, request.FatoraID, request.SheetID, True),
-                        VelratoManufacturingBatchService.InCallerTransaction(connection, transaction, Function() draftEdit(connection, transaction, approvedState.DocumentSnapshot)))
+                        SilaManufacturingBatchService.Load(connection, transaction, request.FatoraID, request.SheetID, True),
+                        SilaManufacturingBatchService.InCallerTransaction(connection, transaction, Function() draftEdit(connection, transaction, approvedState.DocumentSnapshot)))
                     Dim draftExpenses = request.Expenses
                     Dim draftExpected = request.ExpectedExpenses
                     If request.Expenses IsNot Nothing AndAlso request.ExpectedExpenses IsNot Nothing Then
@@ -105,8 +105,8 @@ Partial Public NotInheritable Class VelratoInvoiceDocumentPostingService
                     ' The reapprove token is a fresh source snapshot taken after the draft save.
                     ' The locked-rewrite marker is added only when the caller's original token
                     ' allowed it.
-                    Dim rewriteMarker = If(VelratoInventoryValuationReplayService.TokenAllowsLockedRewrite(request.RevaluationPreviewToken), "|VelratoLockedJournalRewrite", "")
-                    Dim reapproveRequest = CopyApprovedEditRequest(request, draftBatch.Outputs, draftBatch.AllocationMode, request.ManufacturingDiscountPercent, request.WorkOrderLoading, VelratoInventoryValuationReplayService.CaptureSourceSnapshot(connection, transaction, request.FatoraID, request.SheetID) & rewriteMarker)
+                    Dim rewriteMarker = If(SilaInventoryValuationReplayService.TokenAllowsLockedRewrite(request.RevaluationPreviewToken), "|VelratoLockedJournalRewrite", "")
+                    Dim reapproveRequest = CopyApprovedEditRequest(request, draftBatch.Outputs, draftBatch.AllocationMode, request.ManufacturingDiscountPercent, request.WorkOrderLoading, SilaInventoryValuationReplayService.CaptureSourceSnapshot(connection, transaction, request.FatoraID, request.SheetID) & rewriteMarker)
                     Dim currentHeader = Query(connection, transaction, "SELECT * FROM dbo.TblFatora WHERE FatoraID=@invoice AND DocumentType=@sheet", "@invoice", request.FatoraID, "@sheet", request.SheetID).Rows(0)
                     ' Header fields are taken from the current row so the reapprove carries the
                     ' stored values rather than values read before the draft save. Missing columns
@@ -198,7 +198,7 @@ Partial Public NotInheritable Class VelratoInvoiceDocumentPostingService
         ' checked again afterwards, so changes made by the callback are caught.
         If beforeCommit IsNot Nothing Then beforeCommit()
         AssertSnapshot(con, tx, request.FatoraID, request.SheetID, 14, request.ExpectedDocumentSnapshot)
-        VelratoInventoryValuationReplayService.ValidatePreview(con, tx, request.FatoraID, request.SheetID, request.RevaluationPreviewToken)
+        SilaInventoryValuationReplayService.ValidatePreview(con, tx, request.FatoraID, request.SheetID, request.RevaluationPreviewToken)
         VelratoManufacturingReviewService.VerifyRecordedWithin(con, tx, source, actor)
         Return result
     End Function

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.Globalization
 
-Partial Public NotInheritable Class VelratoInvoiceEntryService
+Partial Public NotInheritable Class SilaInvoiceEntryService
 
     Public Shared Function ReapproveExistingInvoiceFromTelegram(fatoraId As Integer, documentType As Integer, ByVal logContext As SilaAiLogContext) As VelratoInvoiceReapprovalLineResult
         Dim lineResult As New VelratoInvoiceReapprovalLineResult With {
@@ -263,7 +263,7 @@ WHERE FatoraID=@fatora_id
                     .QueryShape = "single_lookup",
                     .Action = "print"
                 }
-                Dim table = SilaSqlExecutor.Execute(VelratoSqlSelectBuilder.BuildInvoiceDetailForHeader(saveResult.FatoraID, saveResult.DocumentType, logContext), logContext)
+                Dim table = SilaSqlExecutor.Execute(SilaSqlSelectBuilder.BuildInvoiceDetailForHeader(saveResult.FatoraID, saveResult.DocumentType, logContext), logContext)
                 If table Is Nothing OrElse table.Rows.Count = 0 Then
                     failureMessage = "لم أجد بيانات الفاتورة بعد الحفظ لتوليد PDF."
                     Return Nothing

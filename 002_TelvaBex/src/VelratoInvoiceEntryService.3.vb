@@ -6,7 +6,7 @@ Imports System.Data.SqlClient
 Imports System.Globalization
 Imports System.Text.RegularExpressions
 
-Partial Public NotInheritable Class VelratoInvoiceEntryService
+Partial Public NotInheritable Class SilaInvoiceEntryService
 
     Friend Shared Function SaveStoreInvoice(c As SqlConnection, tx As SqlTransaction, draft As VelratoInvoiceEntryDraft, actor As Integer, preliminary As Boolean, Optional shift As Long = 0L) As VelratoInvoiceEntrySaveResult
         VelratoStoreRepository.DemandWritable(c, tx)
@@ -193,7 +193,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
             SaveWebCommissionRows(c, tx, result, commissionRows)
         End If
         SaveWebExpenses(c, tx, result, expenses)
-        VelratoWebRequests.DesktopDocumentWritten(c, tx, result)
+        SilaWebRequests.DesktopDocumentWritten(c, tx, result)
         ' Optional total assertion; a mismatch keeps the invoice held.
         If asserted IsNot Nothing Then
             ' A non-Nothing comparison result means the totals differ. The invoice then stays held
@@ -210,7 +210,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
     ''' When the desktop lane is inactive, posting runs directly and any failure propagates.
     ''' </summary>
     Private Shared Sub PostOrHoldDesktop(c As SqlConnection, tx As SqlTransaction, result As VelratoInvoiceEntrySaveResult, post As Action)
-        If Not VelratoWebRequests.DesktopLaneActive Then
+        If Not SilaWebRequests.DesktopLaneActive Then
             post.Invoke()
             Return
         End If
@@ -219,11 +219,11 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
         tx.Save("VelratoDesktopPost")
         Try
             post.Invoke()
-        Catch ex As InvalidOperationException When VelratoWebRequests.DesktopPostingRefusal(ex) IsNot Nothing
+        Catch ex As InvalidOperationException When SilaWebRequests.DesktopPostingRefusal(ex) IsNot Nothing
             ' Any other exception leaves the savepoint in place and propagates. The caller decides
             ' about the whole transaction.
             tx.Rollback("VelratoDesktopPost")
-            result.PostingRefused = VelratoWebRequests.DesktopPostingRefusal(ex)
+            result.PostingRefused = SilaWebRequests.DesktopPostingRefusal(ex)
             ' The journal entry was rolled back with the savepoint, so the returned id is cleared.
             result.QaidID = 0
         End Try

@@ -3,7 +3,7 @@ Imports Newtonsoft.Json
 Imports System.Data.SqlClient
 Imports TelvaBex.VelratoDBProvider
 
-Partial Public NotInheritable Class VelratoInvoiceEntryService
+Partial Public NotInheritable Class SilaInvoiceEntryService
 
     Private Shared Function CompareWebAssertedTotals(
         c As SqlConnection,
@@ -23,13 +23,13 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
         ' The asserted journal covers the modes that post a journal. When
         ' tolerant, a failure to build the journal skips its comparison.
         If asserted.JournalStated AndAlso Not headOnly Then
-            Dim leaving As VelratoInvoiceEntryService.VelratoInvoiceApprovalContext = Nothing
-            Dim journal As List(Of VelratoInvoiceEntryService.VelratoInvoiceQaidLine) = Nothing
+            Dim leaving As SilaInvoiceEntryService.VelratoInvoiceApprovalContext = Nothing
+            Dim journal As List(Of SilaInvoiceEntryService.VelratoInvoiceQaidLine) = Nothing
             Try
                 leaving = LoadWebInvoicePostingContext(c, tx, result, cashBoxId)
                 ' The list starts empty, so an invoice that creates no journal is compared as
                 ' having no legs. Every asserted non-stock leg then counts against it.
-                journal = New List(Of VelratoInvoiceEntryService.VelratoInvoiceQaidLine)()
+                journal = New List(Of SilaInvoiceEntryService.VelratoInvoiceQaidLine)()
                 If ShouldCreateInvoiceQaid(leaving) Then
                     journal = BuildApprovalQaidLines(leaving)
                     AppendWebCommissionLegs(c, tx, leaving, journal, actor)
@@ -213,7 +213,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
         End If
 
         Dim expected As New SortedDictionary(Of Integer, Decimal)()
-        For Each assertedLeg As VelratoWebRequests.VelratoWebAssertedLeg In asserted.JournalNet
+        For Each assertedLeg As SilaWebRequests.VelratoWebAssertedLeg In asserted.JournalNet
             Dim sum As Decimal = 0D
             expected.TryGetValue(assertedLeg.AccountId, sum)
             ' Asserted legs on the same account are summed, so one account may be split over

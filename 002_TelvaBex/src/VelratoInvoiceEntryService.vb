@@ -1,24 +1,7 @@
 Imports Newtonsoft.Json
 
-Partial Public NotInheritable Class VelratoInvoiceEntryService
+Partial Public NotInheritable Class SilaInvoiceEntryService
 
-    Private Const PendingSheet As String = "invoice_draft_sheet"
-    Private Const PendingAccount As String = "invoice_draft_account"
-    Private Const PendingItem As String = "invoice_draft_item"
-    Private Const PendingItemRename As String = "invoice_draft_item_rename"
-    Private Const PendingItemsList As String = "invoice_draft_items_list"
-    Private Const PendingStore As String = "invoice_draft_store"
-    Private Const PendingCostCenter As String = "invoice_draft_cost_center"
-    Private Const PendingCurrency As String = "invoice_draft_currency"
-    Private Const PendingPrice As String = "invoice_draft_price"
-    Private Const PendingItemCreateConfirm As String = "invoice_draft_item_create_confirm"
-    Private Const PendingItemCreateUnit As String = "invoice_draft_item_create_unit"
-    Private Const PendingItemCreateCategory As String = "invoice_draft_item_create_category"
-    Private Const PendingConfirm As String = "invoice_draft_confirm"
-    Private Const PendingEdit As String = "invoice_draft_edit"
-    Private Const PendingApprovalSheet As String = "invoice_approval_sheet"
-    Private Const PendingApprovalConfirm As String = "invoice_approval_confirm"
-    Private Const PendingApprovalReview As String = "invoice_approval_review"
     Private Const ItemCreateConfirmShortAction As String = "icc"
     Private Const ItemCreateEditShortAction As String = "ice"
     Private Const ItemCreateCancelShortAction As String = "icx"

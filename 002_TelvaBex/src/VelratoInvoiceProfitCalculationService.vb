@@ -31,7 +31,7 @@ Public NotInheritable Class VelratoInvoiceProfitCalculationService
             "WHERE mo.FatoraID=" & invoiceAlias & ".FatoraID AND mo.DocumentType=" & invoiceAlias & ".DocumentType " &
             "AND mo.Del=0 AND ma.Del=0 AND ma.Posted=1" & operationSuffix & "),0)"
         ' Without the cut-wage schema, only operation wages are counted.
-        If OBJ Is Nothing OrElse Not VelratoMarbleFactoryService.CutWageSchemaReady(OBJ.SQLconn.ConnectionString) Then Return operationCostSql
+        If OBJ Is Nothing OrElse Not SilaMarbleFactoryService.CutWageSchemaReady(OBJ.SQLconn.ConnectionString) Then Return operationCostSql
         Dim materialSuffix As String = If(lineAlias Is Nothing, String.Empty, " AND cw.MaterialLineID=" & lineAlias & ".IDNumber")
         Dim cutWageCostSql As String =
             "ISNULL((SELECT SUM(cw.WageBase) " &

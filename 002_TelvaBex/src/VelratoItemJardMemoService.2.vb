@@ -2,7 +2,7 @@ Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Globalization
 
-Partial Public NotInheritable Class VelratoItemJardMemoService
+Partial Public NotInheritable Class SilaItemJardMemoService
 
     ''' <summary>
     ''' Builds the pre-fill candidates from three sources. Items without expiry take their balance
@@ -203,8 +203,8 @@ WHERE NOT EXISTS (
             {"KmiaJard", jardCalc.PhysicalBaseQuantity},
             {"MovementAfterCount", rollResult.MovementAfterCount},
             {"RolledPhysicalKmia", rollResult.RolledPhysicalQuantity},
-            {VelratoItemJardMemoService.FilterAjez, rollResult.ShortageQuantity},
-            {VelratoItemJardMemoService.FilterZyada, rollResult.SurplusQuantity},
+            {SilaItemJardMemoService.FilterAjez, rollResult.ShortageQuantity},
+            {SilaItemJardMemoService.FilterZyada, rollResult.SurplusQuantity},
             {"ItemCost", costValue},
             {"JardCost", jardCalc.SelectedUnitCost},
             {"AljardQema", rollResult.AdjustmentValue},
@@ -397,11 +397,11 @@ SELECT CASE WHEN EXISTS (
     Private Shared Sub ValidateOperationalShift(shiftId As Long)
         ' Only shift employees are checked. The header shift must be the open shift, and the user
         ' must have joined it.
-        If Not VelratoShiftService.IsCurrentUserShiftEmployee() Then Return
+        If Not SilaShiftService.IsCurrentUserShiftEmployee() Then Return
 
-        Dim openShiftId As Long = VelratoShiftService.GetOpenShiftID(-1)
+        Dim openShiftId As Long = SilaShiftService.GetOpenShiftID(-1)
         If openShiftId <= 0 OrElse shiftId <> openShiftId OrElse
-           Not VelratoShiftService.IsCurrentUserJoinedOpenShift(openShiftId, -1) Then
+           Not SilaShiftService.IsCurrentUserJoinedOpenShift(openShiftId, -1) Then
             Throw New Exception("يجب أن تكون داخل وردية مفتوحة وصالحة قبل اعتماد مذكرة الجرد.")
         End If
     End Sub

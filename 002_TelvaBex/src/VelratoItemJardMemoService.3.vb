@@ -15,7 +15,7 @@ Imports DevExpress.Data.Helpers
 Imports TelvaBex.VelratoItemJardFacade
 
 
-Partial Public NotInheritable Class VelratoItemJardMemoService
+Partial Public NotInheritable Class SilaItemJardMemoService
 
     Partial Private Class JardSessionHeader
         ''' <summary>

@@ -1,33 +1,14 @@
 Imports System.Text.RegularExpressions
 
-Partial Public NotInheritable Class VelratoItemJardMemoService
+Partial Public NotInheritable Class SilaItemJardMemoService
 
-    Public Const StatusDraft As String = "Draft"
-    Public Const StatusApproved As String = "Approved"
-    Public Const StatusCancelled As String = "Cancelled"
 
-    Public Const SourceManual As String = "Manual"
-    Public Const SourceAutoUncounted As String = "AutoUncounted"
-    Public Const SourceAutoZero As String = "AutoZero"
-    Public Const SourceAutoNegative As String = "AutoNegative"
-    Public Const SourceExcel As String = "Excel"
 
-    Public Const FilterAll As String = "All"
-    Public Const FilterCounted As String = "Counted"
     Public Const FilterUncounted As String = "Uncounted"
-    Public Const FilterAjez As String = "Ajez"
-    Public Const FilterZyada As String = "Zyada"
-    Public Const FilterMatched As String = "Matched"
-    Public Const FilterNeedsAdjustment As String = "NeedsAdjustment"
-    Public Const FilterBalanceChanged As String = "BalanceChanged"
 
     Public Const AutoFillUncounted As String = "Uncounted"
-    Public Const AutoFillNegative As String = "Negative"
-    Public Const AutoFillZero As String = "Zero"
 
-    Private Const JardBaseDocumentType As Integer = 24
     Private Const SchemaVersion As Integer = 1
-    Private Const SaveLineChunkSize As Integer = 20
 
     ''' <summary>
     ''' This repeats the filter written out in the ledger queries below, so keep them in step.
@@ -78,7 +59,6 @@ Partial Public NotInheritable Class VelratoItemJardMemoService
     Del=0
  WHERE JardSessionLineID=@line_id"
 
-    Private Const ReadinessSetChunkSize As Integer = 500
 
     Private Const EngineItemDetailsSql As String =
         "
@@ -153,36 +133,7 @@ ORDER BY CASE WHEN ISNULL(u.UnitDefult,0)=1 THEN 0 ELSE 1 END"
     Private Const ItemAllowedSql As String =
         "SELECT CASE WHEN NOT EXISTS(SELECT 1 FROM dbo.TblSheet WHERE SheetID=@SheetID AND ISNULL(AllowFatoraItemGroupSheet,0)=1) THEN 1 WHEN EXISTS( SELECT 1 FROM dbo.TblItem i  INNER JOIN dbo.ViewItemEffectiveSheetScope cs ON cs.ItemID=i.ItemID AND cs.SheetID=@SheetID  WHERE i.ItemID=@ItemID AND ISNULL(i.Del,0)<>1) THEN 1 ELSE 0 END"
 
-    ''' <summary>
-    ''' Balance is KmiaShra minus KmiaPay over counted movements. For example, rows 10/0 and 0/3
-    ''' give 7, and no rows give 0.
-    ''' </summary>
-    Private Const ItemStoreBalanceSql As String =
-        "
-SELECT ISNULL(SUM(ISNULL(h.KmiaShra,0) - ISNULL(h.KmiaPay,0)),0)
-FROM dbo.TblFatoraHaraka h
-INNER JOIN dbo.TblFatora f ON h.FatoraID=f.FatoraID AND h.DocumentType=f.DocumentType
-INNER JOIN dbo.TblSheet s ON h.DocumentType=s.SheetID
-WHERE h.ItemID=@item_id
-  AND h.StoreID=@store_id
-  AND ISNULL(f.DocumentWait,0)<>1
-  AND ISNULL(f.Del,0)<>1
-  AND ISNULL(s.StopFatoraHaraka,0)<>1
-  AND ISNULL(s.DocumentType,0) NOT IN (5,17,13,18)"
 
-    Private Const SlahiaLedgerBalanceSql As String =
-        "
-SELECT ISNULL(SUM(ISNULL(h.KmiaShra,0) - ISNULL(h.KmiaPay,0)),0)
-FROM dbo.TblFatoraHaraka h
-INNER JOIN dbo.TblFatora f ON h.FatoraID=f.FatoraID AND h.DocumentType=f.DocumentType
-INNER JOIN dbo.TblSheet s ON h.DocumentType=s.SheetID
-WHERE h.ItemID=@item_id
-  AND h.StoreID=@store_id
-  AND h.SlahiaDate=@slahia_date
-  AND ISNULL(f.DocumentWait,0)<>1
-  AND ISNULL(f.Del,0)<>1
-  AND ISNULL(s.StopFatoraHaraka,0)<>1
-  AND ISNULL(s.DocumentType,0) NOT IN (5,17,13,18)"
 
     Private Const UndatedExpiryTotalsSql As String =
         "SELECT SUM(ISNULL(sdx.SlahiaMelsavel,0)) AS SlahiaTotal, COUNT(*) AS SlahiaRows FROM dbo.TblSlahiaDate sdx WITH (NOLOCK) WHERE sdx.ItemID=i.ItemID AND sdx.StoreID=@store_id"
@@ -197,18 +148,6 @@ WHERE h.ItemID=@item_id
                                  THEN ISNULL((SELECT SUM(ISNULL(sdx.SlahiaMelsavel,0)) FROM dbo.TblSlahiaDate sdx WITH (NOLOCK) WHERE sdx.ItemID=l.ItemID AND sdx.StoreID=@store_id),0)
                                  ELSE 0 END"
 
-    ''' <summary>
-    ''' The locks last only inside a transaction. There they hold the row until commit, so the
-    ''' balance cannot change between read and write. A missing row reads as 0.
-    ''' </summary>
-    Private Const StoreBookBalanceSql As String =
-        "SELECT ISNULL((SELECT TOP(1) StoreMelsavel FROM dbo.TblStoreItem WITH (UPDLOCK,HOLDLOCK) WHERE ItemID=@item_id AND StoreID=@store_id),0)"
-
-    Private Const SlahiaBookBalanceSql As String =
-        "SELECT ISNULL(SUM(ISNULL(SlahiaMelsavel,0)),0) FROM dbo.TblSlahiaDate WITH (UPDLOCK,HOLDLOCK) WHERE ItemID=@item_id AND StoreID=@store_id AND SlahiaDate=@slahia_date"
-
-    Private Const SlahiaCachedTotalSql As String =
-        "SELECT ISNULL(SUM(ISNULL(SlahiaMelsavel,0)),0) FROM dbo.TblSlahiaDate WITH (UPDLOCK,HOLDLOCK) WHERE ItemID=@item_id AND StoreID=@store_id"
 
     ''' <summary>
     ''' Only movements that carry a SlahiaDate are summed.
@@ -223,43 +162,7 @@ WHERE h.ItemID=@item_id AND h.StoreID=@store_id AND h.SlahiaDate IS NOT NULL
   AND ISNULL(f.DocumentWait,0)<>1 AND ISNULL(f.Del,0)<>1
   AND ISNULL(s.StopFatoraHaraka,0)<>1 AND ISNULL(s.DocumentType,0) NOT IN (5,17,13,18)"
 
-    ''' <summary>
-    ''' Has no store filter, so it sums the item across every store.
-    ''' </summary>
-    Private Const ItemTotalBalanceSql As String =
-        "
-SELECT ISNULL(SUM(ISNULL(h.KmiaShra,0) - ISNULL(h.KmiaPay,0)),0)
-FROM dbo.TblFatoraHaraka h
-INNER JOIN dbo.TblFatora f ON h.FatoraID=f.FatoraID AND h.DocumentType=f.DocumentType
-INNER JOIN dbo.TblSheet s ON h.DocumentType=s.SheetID
-WHERE h.ItemID=@item_id
-  AND ISNULL(f.DocumentWait,0)<>1
-  AND ISNULL(f.Del,0)<>1
-  AND ISNULL(s.StopFatoraHaraka,0)<>1
-  AND ISNULL(s.DocumentType,0) NOT IN (5,17,13,18)"
 
-    Private Const RecalculateLineSql As String =
-        "
-UPDATE dbo.TblItemJardMemoLine
-SET MovementAfterCount=@movement_after_count,
-    RolledPhysicalKmia=@rolled_physical,
-    Ajez=@ajez,
-    Zyada=@zyada,
-    AljardQema=@aljard_qema,
-    KmiaType=@kmia_type,
-    CalcVersion=3,
-    ChangedFromBookKmia=@changed,
-    BalanceRefreshCount=ISNULL(BalanceRefreshCount,0)+CASE WHEN @refresh_increment=1 THEN 1 ELSE 0 END,
-    LastBalanceCheckUser=@edit_user,
-    LastBalanceCheckDate=@edit_date,
-    LastBalanceCheckTime=@edit_time,
-    LastRollForwardUser=@edit_user,
-    LastRollForwardDate=@edit_date,
-    LastRollForwardTime=@edit_time,
-    EditUser=@edit_user,
-    EditDate=@edit_date,
-    EditTime=@edit_time
-WHERE JardSessionLineID=@line_id"
 
     Private Const ExistingLineSql As String =
         "
@@ -271,7 +174,6 @@ WHERE SessionID=@session_id
   AND ((@slahia_date IS NULL AND SlahiaDate IS NULL) OR SlahiaDate=@slahia_date)
 ORDER BY JardSessionLineID DESC"
 
-    Public Const MemoBookDefaultName As String = "دفتر مذكرة الجرد"
 
     ''' <summary>
     ''' Keys compare case-insensitively and are never removed, so each database is checked at

@@ -1,8 +1,7 @@
 Imports System.Data.SqlClient
 
-Partial Public NotInheritable Class VelratoItemMasterMigrationService
+Partial Public NotInheritable Class SilaItemMasterMigrationService
 
-    Public Const MigrationKey As String = "InventoryItemMasterV1"
 
     Private Shared Sub EnsureFinalKeysAndIndexes(connection As SqlConnection, transaction As SqlTransaction)
         ' A code made only of spaces counts as missing, just like NULL.

@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 
-Partial Public NotInheritable Class VelratoItemMasterMigrationService
+Partial Public NotInheritable Class SilaItemMasterMigrationService
 
     ''' <summary>
     ''' Returns True only when every check below passes, and stops at the first failure. Existence

@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports System.Globalization
 Imports System.Text
 
-Partial Public NotInheritable Class VelratoItemMasterMigrationService
+Partial Public NotInheritable Class SilaItemMasterMigrationService
 
     Private Shared Function ResolveSimpleWildcardSourceName(body As String, qualifier As String) As String
         If String.IsNullOrWhiteSpace(qualifier) OrElse Not Text.RegularExpressions.Regex.IsMatch(qualifier, "^[A-Za-z_][A-Za-z0-9_]*$") Then

@@ -5,7 +5,7 @@ Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Globalization
 
-Partial Public NotInheritable Class VelratoManufacturingBatchService
+Partial Public NotInheritable Class SilaManufacturingBatchService
 
     Private Shared Sub AdjustJointRawPhysical(
         con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long,

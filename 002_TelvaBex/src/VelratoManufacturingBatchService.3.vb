@@ -1,4 +1,4 @@
-Partial Public NotInheritable Class VelratoManufacturingBatchService
+Partial Public NotInheritable Class SilaManufacturingBatchService
 
     ''' <summary>
     ''' Checks the drawn raw lines and the product contributions, then prices the outputs.

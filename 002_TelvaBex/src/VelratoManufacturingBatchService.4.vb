@@ -5,7 +5,7 @@ Imports System.Globalization
 Imports System.Linq
 Imports System.Text.RegularExpressions
 
-Partial Public NotInheritable Class VelratoManufacturingBatchService
+Partial Public NotInheritable Class SilaManufacturingBatchService
 
     Private Shared Function MaxFactor(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal item As Long) As Decimal
         ' Without any positive factor for the item, the result is 1.

@@ -5,7 +5,7 @@ Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Linq
 
-Partial Public NotInheritable Class VelratoManufacturingBatchService
+Partial Public NotInheritable Class SilaManufacturingBatchService
 
     Public Sub AddOutput(invoiceID As Long, sheetType As Long, output As SilaManufacturingBatchOutput, Optional storeID As Long = 0, Optional loadRecipe As Boolean = False)
         WithConnection(Sub(con, tx)

@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 
-Partial Public NotInheritable Class VelratoManufacturingBatchService
+Partial Public NotInheritable Class SilaManufacturingBatchService
 
     Private Shared Sub RescaleRecipeContributions(
         con As SqlConnection,

@@ -4,7 +4,7 @@ Option Explicit On
 Imports System.Data.SqlClient
 Imports System.Globalization
 
-Partial Public NotInheritable Class VelratoManufacturingBatchService
+Partial Public NotInheritable Class SilaManufacturingBatchService
     Private Shared Sub ValidateDemandCapacity(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, output As SilaManufacturingBatchOutput)
         ' A new output has no ID yet, so no sales can be booked against it.
         If output.OutputLineID <= 0 Then Return

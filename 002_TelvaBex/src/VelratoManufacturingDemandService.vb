@@ -105,7 +105,7 @@ Public NotInheritable Class VelratoManufacturingDemandService
                     ' A raw store chosen in the preview wins. Otherwise the book's default
                     ' FatoraStoreID is used.
                     Dim rawStore = If(preview.RawStoreID > 0, preview.RawStoreID, L(book, "FatoraStoreID"))
-                    If Not VelratoManufacturingBatchService.CanUseOutputStore(L(book, "FatoraStoreID"), rawStore) Then Throw New UnauthorizedAccessException("تغيير مخزن صرف الخام يحتاج صلاحية تغيير المخزن؛ استخدم المخزن الافتراضي لدفتر التصنيع.")
+                    If Not SilaManufacturingBatchService.CanUseOutputStore(L(book, "FatoraStoreID"), rawStore) Then Throw New UnauthorizedAccessException("تغيير مخزن صرف الخام يحتاج صلاحية تغيير المخزن؛ استخدم المخزن الافتراضي لدفتر التصنيع.")
                     ValidateStore(con, tx, rawStore)
                     Dim clientNo = Convert.ToString(book("TblNoName"), CultureInfo.InvariantCulture)
                     ' The table name is taken from the book row and concatenated into the INSERT
@@ -139,7 +139,7 @@ Public NotInheritable Class VelratoManufacturingDemandService
                     ' first selected sale. An earlier production date leaves it null.
                     ' ValidateReservedSources derives the anchor by the same rule.
                     If fresh.AnchorMovementID.HasValue AndAlso productionDate.Date = fresh.ProductionDate.Date Then anchor = fresh.AnchorMovementID
-                    Dim draft = VelratoManufacturingBatchService.CreateDraft(con, tx, invoice, sheetID, outputs, preview.AllocationMode, anchor, rawStore, True, Nothing)
+                    Dim draft = SilaManufacturingBatchService.CreateDraft(con, tx, invoice, sheetID, outputs, preview.AllocationMode, anchor, rawStore, True, Nothing)
                     ' Return maps are persisted before the links. This happens only after every
                     ' fresh return has been checked as fully resolved.
                     PersistReturnMaps(con, tx, fresh.Returns)
@@ -168,9 +168,9 @@ Public NotInheritable Class VelratoManufacturingDemandService
                     Next
                     ' The draft is reloaded after the links and return maps are written, so the
                     ' snapshot passed to the operation record includes them.
-                    draft = VelratoManufacturingBatchService.Load(con, tx, invoice, sheetID, True)
-                    Using VelratoManufacturingBatchService.EnterBatchWriter(con, tx)
-                        VelratoInvoiceDocumentPostingService.RecordManufacturingOperation(con, tx, invoice, sheetID, If(preview.Mode = SilaManufacturingDemandMode.NetSelectedSales, "إنشاء تصنيع من المبيعات", "إنشاء تصنيع من عجز المخزون"), Nothing, draft.Snapshot)
+                    draft = SilaManufacturingBatchService.Load(con, tx, invoice, sheetID, True)
+                    Using SilaManufacturingBatchService.EnterBatchWriter(con, tx)
+                        SilaInvoiceDocumentPostingService.RecordManufacturingOperation(con, tx, invoice, sheetID, If(preview.Mode = SilaManufacturingDemandMode.NetSelectedSales, "إنشاء تصنيع من المبيعات", "إنشاء تصنيع من عجز المخزون"), Nothing, draft.Snapshot)
                     End Using
                     tx.Commit()
                     Return draft
@@ -258,7 +258,7 @@ Public NotInheritable Class VelratoManufacturingDemandService
         Dim derivedAnchor As Long? = If(productionDate = earliest.Value, CType(order, Long?), Nothing)
         Dim storedAnchor As Long? = If(headerRow.IsNull("AnchorMovementID"), Nothing, CType(L(headerRow, "AnchorMovementID"), Long?))
         If Not Nullable.Equals(storedAnchor, derivedAnchor) Then
-            Using VelratoManufacturingBatchService.EnterBatchWriter(con, tx)
+            Using SilaManufacturingBatchService.EnterBatchWriter(con, tx)
                 ' The update must touch exactly one batch row. Otherwise the THROW rolls the
                 ' statement back and the caller's transaction fails.
                 Execute(con, tx, "UPDATE dbo.TblManufacturingBatch SET AnchorMovementID=@anchor WHERE FatoraID=@invoice AND DocumentType=@sheet; IF @@ROWCOUNT<>1 THROW 51071,N'تغير ترتيب مصادر التصنيع أثناء الاعتماد.',1;", "@anchor", If(derivedAnchor.HasValue, CObj(derivedAnchor.Value), DBNull.Value), "@invoice", invoice, "@sheet", sheet)

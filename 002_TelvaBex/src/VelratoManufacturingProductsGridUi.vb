@@ -360,7 +360,7 @@ Public NotInheritable Class VelratoManufacturingProductsGridUi
 
     Public ReadOnly Property RelativePricesComplete As Boolean
         Get
-            Return VelratoManufacturingBatchService.JointPricesComplete(_rows.Select(Function(row) row.Output))
+            Return SilaManufacturingBatchService.JointPricesComplete(_rows.Select(Function(row) row.Output))
         End Get
     End Property
 

@@ -13,11 +13,11 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
     ''' <summary>منافذ الويب لمستند تصنيع المرمر (غرفة 14) على المنطق المشترك.
     ''' Marble Manufacturing web boundary that strictly delegates to shared services.</summary>
     Friend Shared Function Load(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long) As VelratoManufacturingBatchDocument
-        Return VelratoManufacturingBatchService.Load(con, tx, invoice, sheet, True)
+        Return SilaManufacturingBatchService.Load(con, tx, invoice, sheet, True)
     End Function
 
     Friend Shared Function DocumentSnapshot(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long) As String
-        Return VelratoInvoiceDocumentPostingService.CaptureSnapshot(con, tx, invoice, sheet, 14, True)
+        Return SilaInvoiceDocumentPostingService.CaptureSnapshot(con, tx, invoice, sheet, 14, True)
     End Function
 
     Friend Shared Function CreateDraft(
@@ -34,7 +34,7 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         If Not VelratoPermissionEvaluator.CanExecuteDocument(14, "Create", True) Then
             Throw New UnauthorizedAccessException("ليس لديك إذن إنشاء مذكرة التصنيع.")
         End If
-        Return VelratoManufacturingBatchService.CreateDraft(
+        Return SilaManufacturingBatchService.CreateDraft(
             con,
             tx,
             invoice,
@@ -58,14 +58,14 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         ' The anchor movement is read from the saved document inside the caller's transaction
         ' before the save starts. The delegate captures that value, not anything re-read during
         ' the save.
-        Dim anchor As Long? = VelratoManufacturingBatchService.Load(
+        Dim anchor As Long? = SilaManufacturingBatchService.Load(
             con, tx, invoice, sheet, True).AnchorMovementID
         ' Each draft mutation goes through InCallerTransaction with the caller's con and tx. The
         ' inner service call itself receives only the connection string.
-        Return VelratoManufacturingBatchService.InCallerTransaction(
+        Return SilaManufacturingBatchService.InCallerTransaction(
             con,
             tx,
-            Function() VelratoManufacturingBatchService.SaveDraft(
+            Function() SilaManufacturingBatchService.SaveDraft(
                 con.ConnectionString,
                 invoice,
                 sheet,
@@ -84,10 +84,10 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         rawStore As Long,
         loadRecipe As Boolean,
         expectedSnapshot As String) As VelratoManufacturingBatchDocument
-        Return VelratoManufacturingBatchService.InCallerTransaction(
+        Return SilaManufacturingBatchService.InCallerTransaction(
             con,
             tx,
-            Function() VelratoManufacturingBatchService.AddOutputDraft(
+            Function() SilaManufacturingBatchService.AddOutputDraft(
                 con.ConnectionString,
                 invoice,
                 sheet,
@@ -106,10 +106,10 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         rawStore As Long,
         expectedSnapshot As String,
         replaceManual As Boolean) As VelratoManufacturingBatchDocument
-        Return VelratoManufacturingBatchService.InCallerTransaction(
+        Return SilaManufacturingBatchService.InCallerTransaction(
             con,
             tx,
-            Function() VelratoManufacturingBatchService.ReloadOutputDraft(
+            Function() SilaManufacturingBatchService.ReloadOutputDraft(
                 con.ConnectionString,
                 invoice,
                 sheet,
@@ -126,10 +126,10 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         sheet As Long,
         outputLineID As Long,
         expectedSnapshot As String) As VelratoManufacturingBatchDocument
-        Return VelratoManufacturingBatchService.InCallerTransaction(
+        Return SilaManufacturingBatchService.InCallerTransaction(
             con,
             tx,
-            Function() VelratoManufacturingBatchService.DeleteOutputDraft(
+            Function() SilaManufacturingBatchService.DeleteOutputDraft(
                 con.ConnectionString,
                 invoice,
                 sheet,
@@ -144,10 +144,10 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         sheet As Long,
         contributions As IEnumerable(Of VelratoManufacturingBatchContribution),
         expectedSnapshot As String) As VelratoManufacturingBatchDocument
-        Return VelratoManufacturingBatchService.InCallerTransaction(
+        Return SilaManufacturingBatchService.InCallerTransaction(
             con,
             tx,
-            Function() VelratoManufacturingBatchService.SaveContributionsDraft(
+            Function() SilaManufacturingBatchService.SaveContributionsDraft(
                 con.ConnectionString,
                 invoice,
                 sheet,
@@ -164,10 +164,10 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         rawLineID As Long,
         actualBaseQuantity As Decimal,
         expectedSnapshot As String) As VelratoManufacturingBatchDocument
-        Return VelratoManufacturingBatchService.InCallerTransaction(
+        Return SilaManufacturingBatchService.InCallerTransaction(
             con,
             tx,
-            Function() VelratoManufacturingBatchService.AddManualContributionDraft(
+            Function() SilaManufacturingBatchService.AddManualContributionDraft(
                 con.ConnectionString,
                 invoice,
                 sheet,
@@ -185,10 +185,10 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         values As IDictionary(Of String, Object),
         assignedOutputLineID As Long,
         expectedSnapshot As String) As VelratoManufacturingBatchDocument
-        Return VelratoManufacturingBatchService.InCallerTransaction(
+        Return SilaManufacturingBatchService.InCallerTransaction(
             con,
             tx,
-            Function() VelratoManufacturingBatchService.InsertRawDraft(
+            Function() SilaManufacturingBatchService.InsertRawDraft(
                 con.ConnectionString,
                 invoice,
                 sheet,
@@ -205,10 +205,10 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         mutation As Action(Of SqlConnection, SqlTransaction),
         assignedOutputLineID As Long,
         expectedSnapshot As String) As VelratoManufacturingBatchDocument
-        Return VelratoManufacturingBatchService.InCallerTransaction(
+        Return SilaManufacturingBatchService.InCallerTransaction(
             con,
             tx,
-            Function() VelratoManufacturingBatchService.ExecuteRawMutationDraft(
+            Function() SilaManufacturingBatchService.ExecuteRawMutationDraft(
                 con.ConnectionString,
                 invoice,
                 sheet,
@@ -224,10 +224,10 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         sheet As Long,
         assignedOutputLineID As Long,
         expectedSnapshot As String) As VelratoManufacturingBatchDocument
-        Return VelratoManufacturingBatchService.InCallerTransaction(
+        Return SilaManufacturingBatchService.InCallerTransaction(
             con,
             tx,
-            Function() VelratoManufacturingBatchService.ReconcileRawRowsDraft(
+            Function() SilaManufacturingBatchService.ReconcileRawRowsDraft(
                 con.ConnectionString,
                 invoice,
                 sheet,
@@ -269,7 +269,7 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         End Using
         ' The preview works within the caller's transaction and lock, so whatever it reads stays
         ' consistent with the check above until the caller commits or rolls back.
-        Return VelratoInventoryValuationReplayService.PreviewDecisionWithin(
+        Return SilaInventoryValuationReplayService.PreviewDecisionWithin(
             con, tx, invoice, sheet, proposedApproved, costAsLastPurchase)
     End Function
 
@@ -289,7 +289,7 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         If Not VelratoPermissionEvaluator.CanExecuteDocument(14, operation, True) Then
             Throw New UnauthorizedAccessException("ليس لديك إذن هذه العملية على مذكرة التصنيع.")
         End If
-        Return VelratoInvoiceDocumentPostingService.SaveManufacturingWithin(con, tx, request)
+        Return SilaInvoiceDocumentPostingService.SaveManufacturingWithin(con, tx, request)
     End Function
 
     Friend Shared Sub Delete(
@@ -319,7 +319,7 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         ' Each marble call builds a new VelratoMarbleFactoryService from the connection string and
         ' actor, passing an empty Sub. The work itself still runs on the con and tx given to the
         ' method.
-        Return New VelratoMarbleFactoryService(
+        Return New SilaMarbleFactoryService(
             con.ConnectionString, actorUserNo, Sub()
                                                End Sub).SynchronizeAccrual(
             con, tx, invoice, sheet, baseCurrencyID)
@@ -331,7 +331,7 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         invoice As Long,
         sheet As Long,
         actorUserNo As Long)
-        Dim service = New VelratoMarbleFactoryService(
+        Dim service = New SilaMarbleFactoryService(
             con.ConnectionString, actorUserNo, Sub()
                                                End Sub)
         service.CancelAccrual(con, tx, invoice, sheet)
@@ -342,7 +342,7 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         tx As SqlTransaction,
         actorUserNo As Long,
         draft As VelratoMarbleGroupDraft) As VelratoMarbleSaveResult
-        Return New VelratoMarbleFactoryService(
+        Return New SilaMarbleFactoryService(
             con.ConnectionString, actorUserNo, Sub()
                                                End Sub).SaveGroup(
             con, tx, draft)

@@ -3,8 +3,7 @@ Imports System.Data.SqlClient
 Imports System.Globalization
 Imports System.Text
 
-Partial Public NotInheritable Class VelratoMarbleFactoryService
-    Private ReadOnly _actorID As Long
+Partial Public NotInheritable Class SilaMarbleFactoryService
 
     Public Sub ChangeInvoiceCurrency(con As SqlConnection, tx As SqlTransaction,
                                      invoice As Long, sheet As Long,
@@ -156,19 +155,6 @@ Partial Public NotInheritable Class VelratoMarbleFactoryService
         End If
     End Sub
 
-    Private Const CutReadySql As String =
-        "SELECT CASE WHEN OBJECT_ID(N'dbo.TblMarbleCutWage',N'U') IS NOT NULL " &
-        "AND COL_LENGTH(N'dbo.TblMarbleService',N'Category') IS NOT NULL " &
-        "AND COL_LENGTH(N'dbo.TblMarbleOperation',N'Category') IS NOT NULL " &
-        "AND COL_LENGTH(N'dbo.TblItemNisba',N'NisbaKind') IS NOT NULL THEN 1 ELSE 0 END"
-    Private Const CutUnitReadySql As String =
-        "SELECT CASE WHEN COL_LENGTH(N'dbo.TblMarbleCutWage',N'WageUnit') IS NOT NULL " &
-        "AND COL_LENGTH(N'dbo.TblItemNisba',N'CutUnit') IS NOT NULL THEN 1 ELSE 0 END"
-    ''' <summary>
-    ''' Keyed by server and database name, so each database is checked on its own.
-    ''' </summary>
-    Private Shared ReadOnly CutReadyCache As ConcurrentDictionary(Of String, DateTime)
-    Private Shared ReadOnly CutUnitReadyCache As ConcurrentDictionary(Of String, DateTime)
 
     ''' <summary>
     ''' A ready result is cached as DateTime.MaxValue and never queried again until reset. A

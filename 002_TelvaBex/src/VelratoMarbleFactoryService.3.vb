@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports System.Globalization
 Imports System.Text.Json
 
-Partial Public NotInheritable Class VelratoMarbleFactoryService
+Partial Public NotInheritable Class SilaMarbleFactoryService
 
     ''' <summary>تعريف/تحديث مصنعية وسعر بيعها في عملية واحدة (طريقة التكويد الذكية).</summary>
     Public Function SaveServiceLight(definition As VelratoMarbleServiceDefinition, writePrice As Boolean) As VelratoMarbleCatalogChange

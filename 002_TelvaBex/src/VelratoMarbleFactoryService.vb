@@ -5,7 +5,7 @@ Imports System.Data
 Imports System.Data.SqlClient
 Imports Newtonsoft.Json
 
-Partial Public NotInheritable Class VelratoMarbleFactoryService
+Partial Public NotInheritable Class SilaMarbleFactoryService
 
     Private Shared Function Money3(ByVal value As Decimal) As Decimal
         ' Midpoints round away from zero: 2.0005 gives 2.001 and -2.0005 gives -2.001.

@@ -630,7 +630,7 @@ Friend NotInheritable Class VelratoNativeInventoryCostReconciliation
            (formType = 3 AndAlso (shra <= 0 OrElse pay <> 0)) Then Return "اتجاه كمية الحركة لا يطابق نوع المستند"
         Dim rawCost As Decimal
         Try
-            rawCost = VelratoInventoryValuationReplayService.ReadSavedMovementCostForReport(row)
+            rawCost = SilaInventoryValuationReplayService.ReadSavedMovementCostForReport(row)
         Catch ex As InvalidOperationException
             Return ex.Message
         End Try

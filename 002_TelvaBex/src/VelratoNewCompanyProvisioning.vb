@@ -263,7 +263,7 @@ Public NotInheritable Class VelratoNewCompanyProvisioning
     ''' </summary>
     Private Shared Sub RunLazySchemaCreators(connectionString As String, report As Report)
         RunCreator(report, "القوائم المالية", Sub() VelratoNewCompanyProvisioning.RecordTextError(VelratoFinancialStatementsSchemaService.EnsureSchema(connectionString)))
-        RunCreator(report, "إقفال السنة المالية", Sub() VelratoNewCompanyProvisioning.RecordTextError(VelratoFiscalYearClosingService.EnsureSchema(connectionString)))
+        RunCreator(report, "إقفال السنة المالية", Sub() VelratoNewCompanyProvisioning.RecordTextError(SilaFiscalYearClosingService.EnsureSchema(connectionString)))
         RunCreator(report, "واتساب", Sub() SilaWhatsAppMigrationService.EnsureSchema(connectionString))
         RunCreator(report, "صلاحيات سيلا (تحقق البنية)", Sub() VelratoNewCompanyProvisioning.RecordTextError(SilaPermissionV2SchemaService.EnsureSchema(connectionString, 0L)))
         RunCreator(report, "مركز الأرشيف", Sub() SilaArchiveCenterSchema.Ensure(connectionString))

@@ -1,6 +1,6 @@
 Imports System.Globalization
 
-Partial Public NotInheritable Class VelratoOfflineDeskController
+Partial Public NotInheritable Class SilaOfflineDeskController
     Implements IDisposable
 
     ' ---------- Finding journal accounts ----------

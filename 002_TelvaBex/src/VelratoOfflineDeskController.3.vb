@@ -1,25 +1,10 @@
 Imports System.Globalization
 Imports Newtonsoft.Json.Linq
 
-Partial Public NotInheritable Class VelratoOfflineDeskController
+Partial Public NotInheritable Class SilaOfflineDeskController
     Implements IDisposable
 
-    Public Const StoreUnavailableLine As String = "تعذر فتح مستندات هذا الجهاز الآن. أغلق أي نافذة أخرى للعمل دون اتصال وحاول مرة أخرى."
-    Public Const StoppedLine As String = "أوقف المدير هذا الجهاز عن العمل دون اتصال. مستنداتك محفوظة. راجع المدير."
-    Public Const SaveFailedLine As String = "تعذر حفظ المستند على هذا الجهاز. حاول مرة أخرى، وإن تكرر فراجع المدير."
-    Public Const VoidNotMineLine As String = "لا يمكنك إلغاء مستند سجّله مستخدم آخر."
-    Public Const VoidNotPendingLine As String = "هذا المستند أُرسل أو عولج، فلا يمكن إلغاؤه من هنا. راجع المحاسب."
-    Public Const VoidAlreadyLine As String = "هذا المستند ملغى من قبل."
-    Public Const VoidReasonLine As String = "اكتب سبب الإلغاء."
-    Public Const VoidReasonLongLine As String = "سبب الإلغاء طويل. اختصره إلى 200 حرف."
-    Public Const VoidReasonInvalidLine As String = "سبب الإلغاء يحتوي رموزًا غير مقبولة."
-    Public Const VoidMissingLine As String = "لم يوجد هذا المستند على هذا الجهاز."
-    Public Const VoidedLine As String = "أُلغي المستند. لن يُرسل إلى الشركة."
-    Public Const ShiftHasLaterLine As String = "سُجّلت مستندات بعد هذه الوردية، فلا تُعدَّل ولا تُلغى."
 
-    Private _stopped As Boolean
-    Private _appVersion As String
-    Private _pendingItems As List(Of SilaDeskPendingItem)
 
     Public Function ReadDetails(seq As Long) As SilaDeskDetails
         Dim store As VelratoOfflineStore = AcquireStore()

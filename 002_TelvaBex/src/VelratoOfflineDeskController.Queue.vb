@@ -3,26 +3,11 @@ Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 Imports ZaldaTor
 
-Partial Public NotInheritable Class VelratoOfflineDeskController
+Partial Public NotInheritable Class SilaOfflineDeskController
     Implements IDisposable
 
-    ''' <summary>تنبيه الفتح: المستند المُرسل يُعدَّل من البرنامج الكامل بعد وصوله.</summary>
-    Public Const EditSentLine As String = "أُرسل المستند. يُعدَّل من سيلا بعد وصوله."
-    ''' <summary>تنبيه الفتح: المستند غير مسجّل باسم هذا المستخدم.</summary>
-    Public Const EditNotMineLine As String = "لا يمكنك تعديل مستند سجّله مستخدم آخر."
-    ''' <summary>تنبيه الفتح: المستند ملغى لا يُعدَّل.</summary>
-    Public Const EditVoidedLine As String = "هذا المستند ملغى، فلا يُعدَّل."
-    ''' <summary>تنبيه حفظ التعديل في قائمة المستندات: الرقم الجديد بعد الإلغاء وإعادة الإدخال محليًا.</summary>
-    Public Const EditedStateFormat As String = "عُدّل برقم {0}"
-    ''' <summary>علامة وصفية لسطر عدّ المخزون الذي اعتمده المدير قبل إرساله.</summary>
-    Public Const CountApprovedMark As String = " (ترحيل عند الوصول)"
 
-    Private _status As SilaDeskOpenStatus
 
-    Public Const WaitingSavedLine As String = "المستند محفوظ في الشركة، وينتظر اعتماد المحاسب."
-    Public Const QueueApprovedSuffix As String = "اعتمدتَه"
-    Public Const QueueCountPostedSuffix As String = "رحّلتَه"
-    Private Shared ReadOnly ReasonTexts As Dictionary(Of String, String)
 
     ''' <summary>
     ''' A blank code gives no text, and any code not in the table reads as saved and awaiting the

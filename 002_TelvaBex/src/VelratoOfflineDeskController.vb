@@ -1,24 +1,7 @@
-Partial Public NotInheritable Class VelratoOfflineDeskController
+Partial Public NotInheritable Class SilaOfflineDeskController
     Implements IDisposable
 
-    ''' <summary>
-    ''' Shown by AccountName for account id 0, so a walk-in sale never shows an empty party name.
-    ''' PartyName still returns an empty string for id 0.
-    ''' </summary>
-    Public Const WalkInName As String = "زبون نقدي"
 
-    Private ReadOnly _userNo As Long
-    Private _snapshot As VelratoOfflineSnapshot
-    ''' <summary>
-    ''' Ledger names keyed by id. Built on the first AccountName lookup that misses both the
-    ''' accounts and the book cash accounts, and never rebuilt here. A ledger that changes later is
-    ''' not seen unless this is reset to Nothing.
-    ''' </summary>
-    Private _ledgerNames As Dictionary(Of Long, String)
-    ''' <summary>
-    ''' Created empty on first use by PendingParties. Callers add to that same list.
-    ''' </summary>
-    Private _pendingParties As List(Of SilaDeskParty)
 
 #Region "Mode map"
 

@@ -178,7 +178,7 @@ Public NotInheritable Class VelratoOfflineDialogs
     ''' administrator is named as such, any other user by number.
     ''' Returns the result of adding the row.
     ''' </summary>
-    Public Shared Function RecordAcceptance(ByVal dao As VelratoDataAccess, ByVal userNo As Long, ByVal computerName As String, ByVal versionText As String) As String
+    Public Shared Function RecordAcceptance(ByVal dao As SilaDataAccess, ByVal userNo As Long, ByVal computerName As String, ByVal versionText As String) As String
         ' Nothing is written without data access; the caller gets this text instead.
         If dao Is Nothing Then Return "no connection"
         ' Read once so the date, time, day name and message text all agree.

@@ -596,7 +596,7 @@ Public NotInheritable Class VelratoOfflineFileSync
             If Not SilaWebRepository.Ready(conn, Nothing) Then
                 Return Refuse(result, "not_ready")
             End If
-            If Not VelratoWebRequests.DesktopSwitchOn(conn, Nothing) Then
+            If Not SilaWebRequests.DesktopSwitchOn(conn, Nothing) Then
                 Return Refuse(result, "disabled")
             End If
             '  The file binds every entry to the registered desktop device

@@ -24,7 +24,7 @@ Public NotInheritable Class VelratoOfflineSync
     Public Shared Function IsEnabled(ByVal connectionString As String) As Boolean
         Using connection = New SqlConnection(connectionString)
             connection.Open()
-            Return VelratoWebRequests.DesktopSwitchOn(connection, Nothing)
+            Return SilaWebRequests.DesktopSwitchOn(connection, Nothing)
         End Using
     End Function
 
@@ -368,7 +368,7 @@ Public NotInheritable Class VelratoOfflineSync
                 result.Status = "notready"
                 Return result
             End If
-            If Not VelratoWebRequests.DesktopSwitchOn(connection, Nothing) Then
+            If Not SilaWebRequests.DesktopSwitchOn(connection, Nothing) Then
                 result.Status = "off"
                 Return result
             End If
@@ -413,7 +413,7 @@ Public NotInheritable Class VelratoOfflineSync
                     Dim answer As String = ""
                     ' False means nothing is left for this device, which ends the run normally.
                     ' The call uses its own connection from the connection string.
-                    If Not VelratoWebRequests.ProcessNextDesktop(connectionString, deviceCode, answer) Then Exit Do
+                    If Not SilaWebRequests.ProcessNextDesktop(connectionString, deviceCode, answer) Then Exit Do
                     result.Processed += 1
                 Loop
             Finally

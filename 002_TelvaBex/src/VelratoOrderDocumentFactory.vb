@@ -338,7 +338,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
             "DECLARE @ids TABLE(ID bigint); INSERT INTO [" & targetTable & "](SaveUser) OUTPUT INSERTED.FatoraID INTO @ids(ID) VALUES(@u); SELECT TOP(1) ID FROM @ids;",
             "@u", actor))
         If targetFatoraId <= 0 Then Throw New InvalidOperationException("تعذر حجز رقم المستند الهدف.")
-        Dim documentNo As String = VelratoInvoiceEntryService.GetNextDocumentNo(connection, transaction,
+        Dim documentNo As String = SilaInvoiceEntryService.GetNextDocumentNo(connection, transaction,
             request.TargetSheetID, targetFatoraId)
         ' Falls back to the reserved FatoraID when no document number is produced.
         If String.IsNullOrWhiteSpace(documentNo) Then documentNo = targetFatoraId.ToString(CultureInfo.InvariantCulture)

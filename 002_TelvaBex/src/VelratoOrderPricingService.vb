@@ -223,10 +223,10 @@ Public NotInheritable Class VelratoOrderPricingService
                 ' then undoes only that rebuild, and the repricing and the other receipts are
                 ' kept.
                 transaction.Save(savePoint)
-                Dim outcome As VelratoInvoiceEntryService.VelratoOrderRepricingJournalOutcome =
+                Dim outcome As SilaInvoiceEntryService.VelratoOrderRepricingJournalOutcome =
                     Nothing
                 Try
-                    outcome = VelratoInvoiceEntryService.RebuildPostedReceiptJournalAfterRepricing(
+                    outcome = SilaInvoiceEntryService.RebuildPostedReceiptJournalAfterRepricing(
                         connection, transaction, CInt(period.Key), CInt(period.Value), CInt(actor))
                 Catch sqlEx As SqlException
                     ' خطأ قاعدة البيانات لا يبطل الحفظ؛ نتراجع لنقطة الاستعادة
@@ -234,15 +234,15 @@ Public NotInheritable Class VelratoOrderPricingService
                     transaction.Rollback(savePoint)
                     ' The failed receipt is recorded as a pending adjustment instead of aborting
                     ' the pricing.
-                    VelratoInvoiceEntryService.InsertRepricingPendingAdjustment(
+                    SilaInvoiceEntryService.InsertRepricingPendingAdjustment(
                         connection, transaction, CInt(period.Key), CInt(period.Value), CInt(actor))
                     result.PendingAdjustments += 1
                     Continue For
                 End Try
                 ' Only the Rebuilt and LockedPending outcomes are counted. Any other outcome adds
                 ' nothing.
-                If outcome = VelratoInvoiceEntryService.VelratoOrderRepricingJournalOutcome.Rebuilt Then result.RebuiltJournals += 1
-                If outcome = VelratoInvoiceEntryService.VelratoOrderRepricingJournalOutcome.LockedPending Then result.PendingAdjustments += 1
+                If outcome = SilaInvoiceEntryService.VelratoOrderRepricingJournalOutcome.Rebuilt Then result.RebuiltJournals += 1
+                If outcome = SilaInvoiceEntryService.VelratoOrderRepricingJournalOutcome.LockedPending Then result.PendingAdjustments += 1
             Next
             If periods.Count > 0 Then
                 ' تحديث أرصدة المخزون وكلفة الأصناف لأسطر الاستلام المعاد تقييمها.

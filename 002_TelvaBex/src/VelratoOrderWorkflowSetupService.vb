@@ -436,7 +436,7 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
                 ' The generation advances only when some group was granted and the default scope
                 ' row for the "CG" key is present with ProfileReady 0 and ScopeMode 1.
                 If runtimePublicationReady AndAlso Convert.ToInt32(Scalar(connection, transaction, "SELECT COUNT(*) FROM dbo.TblSecurityDataScope WHERE PrincipalType=1 AND PrincipalID=0 AND ResourceKey=@k AND ProfileReady=0 AND ScopeMode=1", "@k", SilaPermissionPriorPolicy.StorageKey("CG", "", "")), CultureInfo.InvariantCulture) > 0 Then
-                    VelratoPermissionPriorPolicyStore.AdvanceGeneration(connection, transaction)
+                    SilaPermissionPriorPolicyStore.AdvanceGeneration(connection, transaction)
                 End If
             End If
         End If

@@ -1,9 +1,8 @@
 Option Explicit On
 Option Strict On
 
-Partial Public Module VelratoPayrollService
+Partial Public Module SilaPayrollService
 
-    Public Const RowProblem As String = "Problem"
 
     ''' <summary>
     ''' Returns active components whose date range overlaps the period, grouped by employee

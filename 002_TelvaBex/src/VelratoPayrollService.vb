@@ -1,6 +1,6 @@
 Imports System.Globalization
 
-Partial Public Module VelratoPayrollService
+Partial Public Module SilaPayrollService
     ''' <summary>
     ''' Cancelling uses the same path as deleting. The run and any linked journal entry end with
     ''' Del=1 and disappear from every list here.
@@ -20,7 +20,7 @@ Partial Public Module VelratoPayrollService
         ' On a branch database, a non-empty refusal from the outbox stops the delete before
         ' anything is written.
         If VelratoBranchMode.IsBranchDatabase Then
-            Dim refusal As String = VelratoBranchOutbox.OwnedRefusal(OBJ.SQLconn.ConnectionString, "R", payrollRunId)
+            Dim refusal As String = SilaBranchOutbox.OwnedRefusal(OBJ.SQLconn.ConnectionString, "R", payrollRunId)
             If refusal <> "" Then Return refusal
         End If
 

@@ -2,11 +2,8 @@ Option Strict On
 Imports System.Data.SqlClient
 Imports System.Runtime.CompilerServices
 
-Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
+Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
 
-    Private Shared ReadOnly ReadOnlyTableCaches As ConditionalWeakTable(Of SqlTransaction, Dictionary(Of String, DataTable))
-    Private Shared ReadOnly SourceBindingSync As Object
-    Private Shared ReadOnly SourceBindingMemo As Dictionary(Of String, KeyValuePair(Of String, DateTime))
 
     Private Shared Function CurrentNativeGenerationInTransaction(connection As SqlConnection,
                                                                  transaction As SqlTransaction,

@@ -7,7 +7,7 @@ Imports System.Globalization
 Imports System.Text.RegularExpressions
 Imports System.Data.SqlClient
 
-Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
+Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
 
     Private Shared Sub BindRoleCapacities(role As SilaRoleSnapshot,
                                           instance As String,

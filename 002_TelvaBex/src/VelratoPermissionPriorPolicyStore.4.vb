@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System.Data.SqlClient
 
-Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
+Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
     Friend Shared Sub VerifyRoleKeyOnlyChanges(
         connection As SqlConnection,
         transaction As SqlTransaction,

@@ -1,8 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.Globalization
 
-Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
-    Private Const SeededTable As String = "TblSecurityDataScope"
+Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
 
     ''' <summary>
     ''' Runs entirely in the caller's transaction. It reconciles roles, writes prior records for

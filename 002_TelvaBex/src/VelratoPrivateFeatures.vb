@@ -26,7 +26,7 @@ Friend NotInheritable Class VelratoPrivateFeatures
 
     Private Shared Function CurrentKind() As String
         ' A managed entitlement takes precedence. With no selected company the kind is empty.
-        If VelratoCloudRuntime.UsesManagedEntitlement Then Return If(VelratoCloudRuntime.SelectedCloudCompany?.LicenseKind, "")
+        If SilaCloudRuntime.UsesManagedEntitlement Then Return If(SilaCloudRuntime.SelectedCloudCompany?.LicenseKind, "")
         If GlobalVariables.IsModernLicense Then Return If(GlobalVariables.ModernLicenseKind, "").Trim()
         If String.Equals(GlobalVariables.ActivateionType, "Subscription", StringComparison.OrdinalIgnoreCase) Then Return "Subscription"
         ' The older activation type "Full Version" is treated as Perpetual.
@@ -37,7 +37,7 @@ Friend NotInheritable Class VelratoPrivateFeatures
     Private Shared Function CurrentLicenseAllowed() As Boolean
         ' Without licFlag the local license is not evaluated at all.
         If Not GlobalVariables.licFlag Then Return False
-        Dim decision = VelratoActivationRuntime.EvaluateLocalLicense(Nothing)
+        Dim decision = SilaActivationRuntime.EvaluateLocalLicense(Nothing)
         Return decision IsNot Nothing AndAlso decision.IsAllowed
     End Function
 
@@ -61,7 +61,7 @@ Friend NotInheritable Class VelratoPrivateFeatures
         If TestCompanyKey IsNot Nothing Then Return TestCompanyKey
         Dim businessId As String = ""
         Try
-            Dim work = VelratoActivationRuntime.CaptureLicenseWork()
+            Dim work = SilaActivationRuntime.CaptureLicenseWork()
             If work IsNot Nothing AndAlso work.Context IsNot Nothing Then businessId = work.Context.BusinessId.ToString("N")
         Catch
         End Try
@@ -71,9 +71,9 @@ Friend NotInheritable Class VelratoPrivateFeatures
     End Function
 
     Friend Shared Function PerpetualServicesForShell() As Boolean
-        If VelratoCloudRuntime.UsesManagedEntitlement Then
-            Dim company = VelratoCloudRuntime.SelectedCloudCompany
-            Return company IsNot Nothing AndAlso String.Equals(company.Lifecycle, "Paid", StringComparison.OrdinalIgnoreCase) AndAlso VelratoCloudRuntime.CloudEntitlementAllowed
+        If SilaCloudRuntime.UsesManagedEntitlement Then
+            Dim company = SilaCloudRuntime.SelectedCloudCompany
+            Return company IsNot Nothing AndAlso String.Equals(company.Lifecycle, "Paid", StringComparison.OrdinalIgnoreCase) AndAlso SilaCloudRuntime.CloudEntitlementAllowed
         End If
         ' A listed service module grants services without any web decision.
         If ServiceModuleListed(GlobalVariables.ActivationModule) Then Return True
@@ -95,14 +95,14 @@ Friend NotInheritable Class VelratoPrivateFeatures
     Friend Shared Function IsEligible() As Boolean
         If Not String.Equals(System.Convert.ToString(TelvaBexModule.SystemTypeName), System.Convert.ToString(TelvaBexModule.VelratoName), StringComparison.OrdinalIgnoreCase) Then Return False
         Try
-            Dim work = VelratoActivationRuntime.CaptureLicenseWork()
+            Dim work = SilaActivationRuntime.CaptureLicenseWork()
             If work Is Nothing OrElse Not CurrentLicenseAllowed() Then Return False
             Dim kind = CurrentKind()
             Dim services = False
             If String.Equals(kind, "Perpetual", StringComparison.OrdinalIgnoreCase) Then
-                If VelratoCloudRuntime.UsesManagedEntitlement Then
-                    Dim cloudCompany = VelratoCloudRuntime.SelectedCloudCompany
-                    services = cloudCompany IsNot Nothing AndAlso String.Equals(cloudCompany.Lifecycle, "Paid", StringComparison.OrdinalIgnoreCase) AndAlso VelratoCloudRuntime.CloudEntitlementAllowed
+                If SilaCloudRuntime.UsesManagedEntitlement Then
+                    Dim cloudCompany = SilaCloudRuntime.SelectedCloudCompany
+                    services = cloudCompany IsNot Nothing AndAlso String.Equals(cloudCompany.Lifecycle, "Paid", StringComparison.OrdinalIgnoreCase) AndAlso SilaCloudRuntime.CloudEntitlementAllowed
                 Else
                     ' Only the cached seat answer is read here; no web call is made.
                     services = VelratoWebSeats.CachedPerpetualServicesAllowed()
@@ -110,7 +110,7 @@ Friend NotInheritable Class VelratoPrivateFeatures
             End If
             ' The license work must still be current after evaluation. If the license changed
             ' meanwhile, this returns False.
-            Return VelratoActivationRuntime.IsLicenseWorkCurrent(work) AndAlso VelratoPrivateFeaturePolicy.Allows(System.Convert.ToString(TelvaBexModule.SystemTypeName), System.Convert.ToString(TelvaBexModule.VelratoName), True, kind, services)
+            Return SilaActivationRuntime.IsLicenseWorkCurrent(work) AndAlso VelratoPrivateFeaturePolicy.Allows(System.Convert.ToString(TelvaBexModule.SystemTypeName), System.Convert.ToString(TelvaBexModule.VelratoName), True, kind, services)
         Catch ex As Exception
             Trace.TraceWarning("Velrato private-feature eligibility unavailable: " & ex.GetType().Name)
             Return False
@@ -133,9 +133,9 @@ Friend NotInheritable Class VelratoPrivateFeatures
         If Not String.Equals(System.Convert.ToString(TelvaBexModule.SystemTypeName), System.Convert.ToString(TelvaBexModule.VelratoName), StringComparison.OrdinalIgnoreCase) Then Return
         Dim work As SilaLicenseWork = Nothing
         Try
-            work = VelratoActivationRuntime.CaptureLicenseWork()
+            work = SilaActivationRuntime.CaptureLicenseWork()
             ' Only an allowed, non-managed Perpetual license needs the web refresh.
-            If work Is Nothing OrElse Not CurrentLicenseAllowed() OrElse Not String.Equals(CurrentKind(), "Perpetual", StringComparison.OrdinalIgnoreCase) OrElse VelratoCloudRuntime.UsesManagedEntitlement Then Return
+            If work Is Nothing OrElse Not CurrentLicenseAllowed() OrElse Not String.Equals(CurrentKind(), "Perpetual", StringComparison.OrdinalIgnoreCase) OrElse SilaCloudRuntime.UsesManagedEntitlement Then Return
         Catch
             Return
         End Try
@@ -144,7 +144,7 @@ Friend NotInheritable Class VelratoPrivateFeatures
             ' raised on a thread-pool thread.
             Await Task.Run(Function() VelratoWebSeats.RouteAllowsWeb()).ConfigureAwait(False)
             ' Changed is raised only if the license work captured earlier is still current.
-            If VelratoActivationRuntime.IsLicenseWorkCurrent(work) Then ServicesDecisionChanged(Nothing, EventArgs.Empty)
+            If SilaActivationRuntime.IsLicenseWorkCurrent(work) Then ServicesDecisionChanged(Nothing, EventArgs.Empty)
         Catch ex As Exception
             ' Failures are recorded and not rethrown, so the returned task still completes
             ' normally.

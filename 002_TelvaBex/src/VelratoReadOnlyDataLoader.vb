@@ -110,7 +110,7 @@ Public Module VelratoReadOnlyDataLoader
         Next
         ' Each run of the delegate opens its own connection and transaction, so a repeated run
         ' starts with no lock held.
-        Return Task.Run(Function() VelratoInvoiceDocumentPostingService.RetryDisplayRead(
+        Return Task.Run(Function() SilaInvoiceDocumentPostingService.RetryDisplayRead(
             Function()
                 Using source As New SqlConnection(capturedConnectionString)
                     source.Open()

@@ -137,8 +137,8 @@ Public NotInheritable Class VelratoReceiptFastSave
     Friend Shared Sub NewRowsWithin(connectionString As String,
                                     connection As SqlConnection, transaction As SqlTransaction,
                                     ByRef esalRow As DataRow, ByRef qaidNoRow As DataRow)
-        esalRow = VelratoDataAccess.NewLegacyInsertTable(Schema(connectionString, "TblEsal", connection, transaction)).NewRow()
-        qaidNoRow = VelratoDataAccess.NewLegacyInsertTable(Schema(connectionString, "TblQaidNo", connection, transaction)).NewRow()
+        esalRow = SilaDataAccess.NewLegacyInsertTable(Schema(connectionString, "TblEsal", connection, transaction)).NewRow()
+        qaidNoRow = SilaDataAccess.NewLegacyInsertTable(Schema(connectionString, "TblQaidNo", connection, transaction)).NewRow()
         ' Loaded only to warm the cache for the save that follows.
         Schema(connectionString, "TblQaid", connection, transaction)
     End Sub
@@ -160,7 +160,7 @@ Public NotInheritable Class VelratoReceiptFastSave
                 "EXEC @lock=sys.sp_getapplock @Resource=N'Velrato.Invoice.InventoryPosting',@LockMode=N'Exclusive',@LockOwner=N'Transaction',@LockTimeout=20000; " &
                 "IF @lock<0 THROW 51000,N'تعذر بدء حفظ الإيصال؛ توجد عملية أخرى قيد الحفظ. أعد المحاولة بعد اكتمالها.',1; " &
                 "DECLARE @ids TABLE(ID bigint); " &
-                "INSERT INTO " & VelratoDataAccess.QuoteTableName(request.NumberTable) &
+                "INSERT INTO " & SilaDataAccess.QuoteTableName(request.NumberTable) &
                 " (SaveUser) OUTPUT INSERTED.EsalID INTO @ids(ID) VALUES (@user); " &
                 "SELECT ID FROM @ids; " &
                 "SELECT TOP(1) DocumentNo FROM TblEsal a WHERE EsalID<>0  AND DocumentType=@sheet ORDER BY EsalID DESC;", connection, transaction)
@@ -205,14 +205,14 @@ Public NotInheritable Class VelratoReceiptFastSave
         Dim journalLines = If(request.JournalLines IsNot Nothing, request.JournalLines.Invoke(esalText, documentNo), BuildJournalLines(request, esalText))
         If journalLines Is Nothing OrElse journalLines.Count = 0 Then Throw New InvalidOperationException("لا توجد سطور قيد للإيصال.")
 
-        Dim qaidTable = VelratoDataAccess.NewLegacyInsertTable(qaidSchema)
+        Dim qaidTable = SilaDataAccess.NewLegacyInsertTable(qaidSchema)
         ' Matches the culture the journal text was formatted in, so the field values are read
         ' back with the same separators.
         qaidTable.Locale = CultureInfo.CurrentCulture
         Dim rows As New List(Of DataRow)()
         For Each entry In journalLines
             Dim row = qaidTable.NewRow()
-            VelratoDataAccess.ApplyLegacyFieldValues(row, entry)
+            SilaDataAccess.ApplyLegacyFieldValues(row, entry)
             ' A single line without a positive account aborts the whole save.
             If row.IsNull("TreeID") OrElse Convert.ToDecimal(row("TreeID"), CultureInfo.InvariantCulture) <= 0D Then _
                 Throw New InvalidOperationException("يوجد خطأ في ملف الحسابات, يجب الإتصال بمسـؤول النظـام")
@@ -242,12 +242,12 @@ Public NotInheritable Class VelratoReceiptFastSave
             sql.Parameters.Add("@esal", SqlDbType.BigInt).Value = result.EsalID
             sql.Parameters.Add("@sheet", SqlDbType.BigInt).Value = request.SheetID
             batch.Append("DECLARE @qaidIds TABLE(ID bigint); DECLARE @qaid bigint; ")
-            batch.Append(VelratoDataAccess.AppendLegacyInsert(
-                sql, VelratoDataAccess.QuoteTableName("TblEsal"), esalSchema, esalRow, "@e", Nothing)).Append("; ")
+            batch.Append(SilaDataAccess.AppendLegacyInsert(
+                sql, SilaDataAccess.QuoteTableName("TblEsal"), esalSchema, esalRow, "@e", Nothing)).Append("; ")
             batch.Append("DELETE FROM TblQaid WHERE (DocumentID=@esal  AND DocumentType=@sheet) OR DocumentID=0; ")
             batch.Append("DELETE FROM TblQaidNo WHERE (DocumentID=@esal  AND DocumentType=@sheet) OR DocumentID=0; ")
-            Dim qaidNoInsertSql = VelratoDataAccess.AppendLegacyInsert(
-                sql, VelratoDataAccess.QuoteTableName("TblQaidNo"), qaidNoSchema, qaidNoRow, "@n", Nothing)
+            Dim qaidNoInsertSql = SilaDataAccess.AppendLegacyInsert(
+                sql, SilaDataAccess.QuoteTableName("TblQaidNo"), qaidNoSchema, qaidNoRow, "@n", Nothing)
             ' AppendLegacyInsert's text must contain ") VALUES (" exactly once for the OUTPUT
             ' clause to be spliced in. If it does not match, nothing is captured, @qaid stays
             ' NULL and the next statement throws.
@@ -261,8 +261,8 @@ Public NotInheritable Class VelratoReceiptFastSave
                 {"QaidID", "@qaid"}}
 
             For index = 0 To rows.Count - 1
-                batch.Append(VelratoDataAccess.AppendLegacyInsert(
-                    sql, VelratoDataAccess.QuoteTableName("TblQaid"), qaidSchema, rows(index),
+                batch.Append(SilaDataAccess.AppendLegacyInsert(
+                    sql, SilaDataAccess.QuoteTableName("TblQaid"), qaidSchema, rows(index),
                     "@q" & index.ToString(CultureInfo.InvariantCulture) & "_", qaidIdAssignment)).Append("; ")
             Next
 
@@ -491,12 +491,12 @@ Public NotInheritable Class VelratoReceiptFastSave
             Dim journalLines = request.JournalLines.Invoke(esalId.ToString(CultureInfo.CurrentCulture), documentNo)
             If journalLines Is Nothing OrElse journalLines.Count = 0 Then Throw New InvalidOperationException("WEB_POSTING_CONTEXT")
 
-            Dim qaidTable = VelratoDataAccess.NewLegacyInsertTable(qaidSchema)
+            Dim qaidTable = SilaDataAccess.NewLegacyInsertTable(qaidSchema)
             qaidTable.Locale = CultureInfo.CurrentCulture
             Dim rows As New List(Of DataRow)()
             For Each entry In journalLines
                 Dim row = qaidTable.NewRow()
-                VelratoDataAccess.ApplyLegacyFieldValues(row, entry)
+                SilaDataAccess.ApplyLegacyFieldValues(row, entry)
                 If row.IsNull("TreeID") OrElse Convert.ToDecimal(row("TreeID"), CultureInfo.InvariantCulture) <= 0D Then _
                     Throw New InvalidOperationException("WEB_ACCOUNT_UNAVAILABLE")
                 rows.Add(row)
@@ -545,8 +545,8 @@ Public NotInheritable Class VelratoReceiptFastSave
                 Dim qaidIdAssignment As New Dictionary(Of String, String)(StringComparer.Ordinal) From {
                     {"QaidID", "@qaid"}}
                 For index = 0 To rows.Count - 1
-                    batch.Append(VelratoDataAccess.AppendLegacyInsert(
-                        sql, VelratoDataAccess.QuoteTableName("TblQaid"), qaidSchema, rows(index),
+                    batch.Append(SilaDataAccess.AppendLegacyInsert(
+                        sql, SilaDataAccess.QuoteTableName("TblQaid"), qaidSchema, rows(index),
                         "@q" & index.ToString(CultureInfo.InvariantCulture) & "_", qaidIdAssignment)).Append("; ")
                 Next
                 AppendDimensionSync(batch, request)
@@ -578,7 +578,7 @@ Public NotInheritable Class VelratoReceiptFastSave
                 If schema.Length = 0 Then Continue For
                 Dim parameter = prefix & fields.Count.ToString(CultureInfo.InvariantCulture)
                 command.Parameters.Add(parameter, CType(Convert.ToInt32(schema(0)("ProviderType"), CultureInfo.InvariantCulture), SqlDbType)).Value = row(column)
-                fields.Add(VelratoDataAccess.QuoteTableName(column) & "=" & parameter)
+                fields.Add(SilaDataAccess.QuoteTableName(column) & "=" & parameter)
             End If
         Next
         Return String.Join(", ", fields)
@@ -597,7 +597,7 @@ Public NotInheritable Class VelratoReceiptFastSave
         ' Copies are returned so callers can never alter the cached schema.
         If SchemaCache.TryGetValue(key, cached) Then Return cached.Copy()
 
-        Using command As New SqlCommand("SELECT TOP(0) * FROM " & VelratoDataAccess.QuoteTableName(tableName), connection, transaction)
+        Using command As New SqlCommand("SELECT TOP(0) * FROM " & SilaDataAccess.QuoteTableName(tableName), connection, transaction)
             Using reader = command.ExecuteReader(CommandBehavior.SchemaOnly Or CommandBehavior.KeyInfo)
                 Dim table = reader.GetSchemaTable()
                 If table Is Nothing OrElse table.Rows.Count = 0 Then _
@@ -642,8 +642,8 @@ Public NotInheritable Class VelratoReceiptFastSave
         If Not SchemaCache.TryGetValue(connectionString & vbNullChar & "TBLQAIDNO", qaidNoSchema) Then Return False
         If Not SchemaCache.ContainsKey(connectionString & vbNullChar & "TBLQAID") Then Return False
 
-        Dim newEsalRow = VelratoDataAccess.NewLegacyInsertTable(esalSchema.Copy()).NewRow()
-        Dim newQaidNoRow = VelratoDataAccess.NewLegacyInsertTable(qaidNoSchema.Copy()).NewRow()
+        Dim newEsalRow = SilaDataAccess.NewLegacyInsertTable(esalSchema.Copy()).NewRow()
+        Dim newQaidNoRow = SilaDataAccess.NewLegacyInsertTable(qaidNoSchema.Copy()).NewRow()
         TelvaBexModule.OBJ.ApplyFormValuesToRow(newEsalRow, form, {"EsalID", "DocumentNo"})
         TelvaBexModule.OBJ.ApplyFormValuesToRow(newQaidNoRow, form, {"DocumentID", "QaidNote", "DocumentNo", "EsalID"})
         esalRow = newEsalRow

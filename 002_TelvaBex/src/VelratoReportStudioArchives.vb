@@ -213,7 +213,7 @@ Friend NotInheritable Class VelratoReportStudioArchives
     End Function
 
     Private Shared Function BuildCentralConnectionString() As String
-        If VelratoCloudRuntime.IsOnline Then Return VelratoConnectionSettings.CnServer
+        If SilaCloudRuntime.IsOnline Then Return VelratoConnectionSettings.CnServer
         Dim builder As SqlConnectionStringBuilder = New SqlConnectionStringBuilder() With {
             .DataSource = VelratoConnectionSettings.server_name,
             .InitialCatalog = VelratoConnectionSettings.Company_db

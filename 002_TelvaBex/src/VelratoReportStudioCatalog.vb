@@ -15,7 +15,7 @@ Friend NotInheritable Class VelratoReportStudioCatalog
     ''' </summary>
     Friend Shared Function Entries(context As VelratoReportStudioContext) As JArray
         Dim result As New JArray()
-        If Not context.IsWeb Then Return VelratoWebPrints.StudioNativeCatalog(context)
+        If Not context.IsWeb Then Return SilaWebPrints.StudioNativeCatalog(context)
         VelratoReportStudioService.Demand(context)
         Using connection As New SqlConnection(context.Source)
             connection.Open()
@@ -26,7 +26,7 @@ Friend NotInheritable Class VelratoReportStudioCatalog
             For Each row As DataRow In table.Rows
                 ' These keys are skipped here because the loops after the connection closes add
                 ' them. Keeping them would list those reports twice.
-                If VelratoWebPrints.IsStudioNativeStatementKey(Convert.ToString(row("ReportKey"))) OrElse VelratoWebPrints.IsStudioComparisonKey(Convert.ToString(row("ReportKey"))) Then Continue For
+                If SilaWebPrints.IsStudioNativeStatementKey(Convert.ToString(row("ReportKey"))) OrElse SilaWebPrints.IsStudioComparisonKey(Convert.ToString(row("ReportKey"))) Then Continue For
                 Dim allColumns = JArray.Parse(Convert.ToString(row("Columns")))
                 Dim columns As New JArray()
                 For Each column As JObject In allColumns
@@ -56,10 +56,10 @@ Friend NotInheritable Class VelratoReportStudioCatalog
         End Using
         ' Rights are demanded again before the appended entries are built.
         VelratoReportStudioService.Demand(context)
-        For Each item As JObject In VelratoWebPrints.StudioNativeStatementEntries(context)
+        For Each item As JObject In SilaWebPrints.StudioNativeStatementEntries(context)
             result.Add(item)
         Next
-        For Each item As JObject In VelratoWebPrints.StudioComparisonEntries(context)
+        For Each item As JObject In SilaWebPrints.StudioComparisonEntries(context)
             result.Add(item)
         Next
         Return result
@@ -136,11 +136,11 @@ Friend NotInheritable Class VelratoReportStudioCatalog
             resolvedParams(definition.Period.ToKey) = range.Value.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
         End If
         token.ThrowIfCancellationRequested()
-        Dim report As VelratoWebPrints.ReportResult
-        If VelratoWebPrints.IsStudioComparisonKey(definition.SourceKey) Then
-            report = VelratoWebPrints.LoadStudioComparison(context, definition.SourceKey, resolvedParams, token)
-        ElseIf VelratoWebPrints.IsStudioNativeStatementKey(definition.SourceKey) Then
-            report = VelratoWebPrints.LoadStudioNativeStatement(context, definition.SourceKey, resolvedParams)
+        Dim report As SilaWebPrints.ReportResult
+        If SilaWebPrints.IsStudioComparisonKey(definition.SourceKey) Then
+            report = SilaWebPrints.LoadStudioComparison(context, definition.SourceKey, resolvedParams, token)
+        ElseIf SilaWebPrints.IsStudioNativeStatementKey(definition.SourceKey) Then
+            report = SilaWebPrints.LoadStudioNativeStatement(context, definition.SourceKey, resolvedParams)
         ElseIf context.IsWeb Then
             ' Web runs build a single print row holding the key, the compact params JSON and the
             ' web session ID, which is then passed to LoadReport.
@@ -149,13 +149,13 @@ Friend NotInheritable Class VelratoReportStudioCatalog
             print.Columns.Add("Params", GetType(String))
             print.Columns.Add("SessionID", GetType(Guid))
             Dim row = print.Rows.Add(definition.SourceKey, resolvedParams.ToString(Newtonsoft.Json.Formatting.None), context.WebSessionID)
-            Dim sessionUser = VelratoWebPrints.LoadPrintUser(context.Source, context.Actor)
+            Dim sessionUser = SilaWebPrints.LoadPrintUser(context.Source, context.Actor)
             ' The print user is tied to the current web session, whatever session it was loaded
             ' with.
             sessionUser.SessionID = context.WebSessionID
-            report = VelratoWebPrints.LoadReport(context.Source, sessionUser, row, True)
+            report = SilaWebPrints.LoadReport(context.Source, sessionUser, row, True)
         Else
-            report = VelratoWebPrints.LoadStudioNativeReport(context, definition.SourceKey, resolvedParams)
+            report = SilaWebPrints.LoadStudioNativeReport(context, definition.SourceKey, resolvedParams)
         End If
         token.ThrowIfCancellationRequested()
         ' Rights are checked again after loading, so data is not materialized for a session that

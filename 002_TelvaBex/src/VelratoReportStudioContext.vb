@@ -298,7 +298,7 @@ Public NotInheritable Class VelratoReportStudioContext
                 branch = Convert.ToInt64(context.Rows(0)("BranchID"), Globalization.CultureInfo.InvariantCulture)
             End Using
             Dim authority As VelratoAiArtifactAuthority.Snapshot = VelratoAiArtifactAuthority.Capture(source, current, sessionId)
-            Dim user As VelratoWebPrints.PrintUser = VelratoWebPrints.LoadPrintUser(source, current)
+            Dim user As SilaWebPrints.PrintUser = SilaWebPrints.LoadPrintUser(source, current)
             Dim userRow As DataRow = SilaPermissionDiagnostics.LoadLegacyRow(current, source)
             Dim generation As String = VelratoPermissionEvaluator.GenerationForReader(source, current)
             Dim permissionAuthority As SilaPermissionSnapshot = VelratoPermissionEvaluator.SnapshotForSource(current, source, generation)
@@ -427,10 +427,10 @@ Public NotInheritable Class VelratoReportStudioContext
                 connection.Open()
                 Using transaction = connection.BeginTransaction(
                 IsolationLevel.Serializable)
-                    VelratoPermissionPriorPolicyStore.LockCompanyForRead(connection, transaction)
-                    If VelratoPermissionPriorPolicyStore.CurrentNativeGenerationWithin(
+                    SilaPermissionPriorPolicyStore.LockCompanyForRead(connection, transaction)
+                    If SilaPermissionPriorPolicyStore.CurrentNativeGenerationWithin(
                    connection, transaction, Actor) <> Generation Then Return False
-                    If VelratoPermissionPriorPolicyStore.ReadSourceBinding(
+                    If SilaPermissionPriorPolicyStore.ReadSourceBinding(
                    connection, transaction) <> SourceBinding Then Return False
                     transaction.Commit()
                 End Using

@@ -271,11 +271,11 @@ Friend NotInheritable Class VelratoReportStudioEntityResolution
                     If Convert.ToInt64(VelratoStoreRepository.Scalar(conn, Nothing, "SELECT ISNULL((SELECT UserNo FROM velrato_web.v1_ctx()),-1)"), Globalization.CultureInfo.InvariantCulture) <> context.Actor Then Throw New UnauthorizedAccessException()
                 End If
                 Using tx = conn.BeginTransaction(IsolationLevel.Serializable)
-                    VelratoPermissionPriorPolicyStore.LockCompanyForRead(conn, tx)
+                    SilaPermissionPriorPolicyStore.LockCompanyForRead(conn, tx)
                     ' Inside the serializable transaction, the permission generation and source
                     ' binding must still equal those captured in context. Otherwise the read is
                     ' refused.
-                    If VelratoPermissionPriorPolicyStore.CurrentNativeGenerationWithin(conn, tx, context.Actor) <> context.Generation OrElse VelratoPermissionPriorPolicyStore.ReadSourceBinding(conn, tx) <> context.SourceBinding Then Throw New UnauthorizedAccessException()
+                    If SilaPermissionPriorPolicyStore.CurrentNativeGenerationWithin(conn, tx, context.Actor) <> context.Generation OrElse SilaPermissionPriorPolicyStore.ReadSourceBinding(conn, tx) <> context.SourceBinding Then Throw New UnauthorizedAccessException()
                     If kind = "branch" AndAlso Not context.SeeAllBranches Then
                         Dim allowed = VelratoBranchService.AllowedBranchIds(conn, tx, context.Actor), main = VelratoStoreRepository.Table(conn, tx, "SELECT BranchID FROM dbo.TblBranch WITH(HOLDLOCK) WHERE ISNULL(Del,0)<>1 AND ISNULL(IsMainBranch,0)=1 AND ISNULL(HideBranch,0)=0")
                         If main.Rows.Count <> 1 Then Throw New InvalidOperationException("الفرع الرئيسي غير محدد بشكل وحيد.")

@@ -1,4 +1,4 @@
-Partial Public NotInheritable Class VelratoReportWizardService
+Partial Public NotInheritable Class SilaReportWizardService
     Private Shared Function BuildDateRangeFromPeriodKey(periodKey As String) As VelratoPlanDateRange
         Select Case If(periodKey, "").Trim().ToLowerInvariant()
             Case "all"

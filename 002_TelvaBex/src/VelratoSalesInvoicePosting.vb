@@ -23,7 +23,7 @@ Public NotInheritable Class VelratoSalesInvoicePosting
     ''' </summary>
     Friend Function Prepare(ByVal connection As SqlClient.SqlConnection, ByVal transaction As SqlClient.SqlTransaction, ByVal invoice As Long, ByVal sheet As Long, ByVal kind As Integer) As Long
         If kind < 1 OrElse kind > 4 OrElse HeaderValues Is Nothing OrElse Authority Is Nothing OrElse String.IsNullOrWhiteSpace(ExpectedStamp) Then Throw New InvalidOperationException("لم تكتمل قراءة الفاتورة قبل الترحيل. أعد عرضها ثم حاول مجددًا.")
-        VelratoInvoiceDocumentPostingService.AssertInvoiceMutationAllowed(connection, transaction, invoice, sheet, True)
+        SilaInvoiceDocumentPostingService.AssertInvoiceMutationAllowed(connection, transaction, invoice, sheet, True)
         ' This is an ordinal match against the stamp read when the invoice was shown. Any change
         ' since then stops the post before anything is written.
         If Not String.Equals(ExpectedStamp, SilaInvoiceLineOrderService.ReadOpeningStampWithLockHeld(connection, transaction, invoice, sheet), StringComparison.Ordinal) Then Throw New DBConcurrencyException("تغيرت الفاتورة منذ عرضها. أعد قراءتها قبل الترحيل.")

@@ -5,7 +5,7 @@ Imports DevExpress.XtraReports
 Imports DevExpress.XtraSpreadsheet
 Imports Newtonsoft.Json
 
-Partial Public Module VelratoShiftService
+Partial Public Module SilaShiftService
 
     ''' <summary>
     ''' Reports whether any shift column, table or index is missing. TblKhedma and TblAlamalyat are

@@ -4,7 +4,7 @@ Imports System.Net.Http
 Imports System.Text.RegularExpressions
 Imports System.Web.Script.Serialization
 
-Partial Public Module VelratoShiftService
+Partial Public Module SilaShiftService
     ''' <summary>
     ''' -1 means the current user, and 0 returns True because there is nothing to leave. Only open
     ''' memberships, where MemberStatus is 0 or NULL, are closed. Any exception returns False.

@@ -1,6 +1,6 @@
 Imports System.Data
 
-Partial Public Module VelratoShiftService
+Partial Public Module SilaShiftService
 
     ''' <summary>
     ''' Returns one row per cash or bank account touched by the shift, with book figures and any

@@ -1,6 +1,6 @@
 Imports DevExpress.XtraEditors
 
-Partial Public Module VelratoShiftService
+Partial Public Module SilaShiftService
 
 #Region " عمليات الوردية الحالية "
 

@@ -1,9 +1,8 @@
 Imports System.Data.SqlClient
 
-Partial Public Module VelratoShiftService
+Partial Public Module SilaShiftService
 
 
-    Private Const ShiftCloseSqlErrorMarker As String = "VELRATO_SHIFT_CLOSE_SQL_ERROR|"
     ''' <summary>
     ''' This is one flag for the whole module, not one per connection string. It becomes True only
     ''' after the last step succeeds (348) or when the gate reports success (373).

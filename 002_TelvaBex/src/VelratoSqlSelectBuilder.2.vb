@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports System.Globalization
 Imports System.Text
 
-Partial Public NotInheritable Class VelratoSqlSelectBuilder
+Partial Public NotInheritable Class SilaSqlSelectBuilder
 
     Private Shared Sub AddReceiptWelvezoColumns(selectExpressions As List(Of String),
                                                optionalJoins As List(Of String),

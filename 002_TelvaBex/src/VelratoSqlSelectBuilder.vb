@@ -2,7 +2,7 @@ Imports System.Globalization
 Imports System.Text
 Imports System.Text.RegularExpressions
 
-Partial Public NotInheritable Class VelratoSqlSelectBuilder
+Partial Public NotInheritable Class SilaSqlSelectBuilder
     Private Sub New()
     End Sub
 

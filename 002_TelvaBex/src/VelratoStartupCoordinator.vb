@@ -226,7 +226,7 @@ Public NotInheritable Class VelratoStartupCoordinator
             Dim route = facts.Route
             Dim cloudAuthority As DateTime? = Nothing
             If route = "cloud" Then
-                cloudAuthority = VelratoCloudRuntime.BranchGrantAuthorityUtc
+                cloudAuthority = SilaCloudRuntime.BranchGrantAuthorityUtc
                 ' Server-confirmed only: an unconfirmed cloud grant is not recorded.
                 If Not cloudAuthority.HasValue OrElse cloudAuthority.Value = DateTime.MinValue Then Return
             End If
@@ -322,14 +322,14 @@ Public NotInheritable Class VelratoStartupCoordinator
         End SyncLock
         ' This is captured on the calling thread before Task.Run, so the background refresh works
         ' from the state at the moment it was queued.
-        licenseWork = VelratoActivationRuntime.CaptureLicenseWork()
+        licenseWork = SilaActivationRuntime.CaptureLicenseWork()
         Task.Run(Sub()
                      Try
                          ' A queue or cancel that arrives before this task starts makes it skip
                          ' the online call entirely.
                          If refreshCancellation.IsCancellationRequested Then Return
-                         Dim refreshResult = VelratoActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Startup, 6, licenseWork)
-                         If Not VelratoActivationRuntime.ShouldStopApplication(refreshResult) Then Return
+                         Dim refreshResult = SilaActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Startup, 6, licenseWork)
+                         If Not SilaActivationRuntime.ShouldStopApplication(refreshResult) Then Return
                          ' Any later queue or cancel increments the generation, so an older task's
                          ' stop result is dropped here and cannot revoke newer work.
                          If refreshGeneration <> Volatile.Read(_silentLicenseRefreshGeneration) Then Return
@@ -367,9 +367,9 @@ Public NotInheritable Class VelratoStartupCoordinator
     ''' supersedes it.
     ''' </summary>
     Private Shared Function ConfirmedStopStillAuthoritative(candidate As SilaLicenseRefreshResult) As Boolean
-        If Not VelratoActivationRuntime.ShouldStopApplication(candidate) Then Return False
-        If VelratoActivationRuntime.IsCurrentAuthoritativeStop(candidate) Then Return True
-        Dim current = VelratoActivationRuntime.LastRefreshResult
+        If Not SilaActivationRuntime.ShouldStopApplication(candidate) Then Return False
+        If SilaActivationRuntime.IsCurrentAuthoritativeStop(candidate) Then Return True
+        Dim current = SilaActivationRuntime.LastRefreshResult
         Return current Is Nothing OrElse current.AuthorityKind <> VelratoLicenseRefreshAuthorityKind.Authoritative
     End Function
 
@@ -458,17 +458,17 @@ Public NotInheritable Class VelratoStartupCoordinator
                 ' the new licence company is selected.
                 VelratoRuntimeServiceCoordinator.StopUserScope(mainForm)
                 Await VelratoRuntimeServiceCoordinator.ResetCompanyScopeAsync()
-                VelratoActivationRuntime.ClearLicenseCompany()
+                SilaActivationRuntime.ClearLicenseCompany()
                 mainForm.PrepareForReauthentication()
                 phase = "اختيار سياق ترخيص الشركة"
                 If localProfile Is Nothing Then
-                    VelratoActivationRuntime.SelectLicenseCompany(configurationConnection, selectedRegistryKey)
+                    SilaActivationRuntime.SelectLicenseCompany(configurationConnection, selectedRegistryKey)
                 Else
                     Dim branchIdentity = SilaBranchStartupIdentity.Resolve(localProfile, configurationConnection, selectedRegistryKey, False)
                     ' This is thrown into the catch below, so the user sees it through the startup
                     ' failure text for this phase.
                     If branchIdentity Is Nothing Then Throw New InvalidOperationException("هذا الجهاز لم يفتح الشركة والاتصال متاح بعد آخر تحديث. انتظر عودة الاتصال وافتح الشركة مرة واحدة، وبعدها يكمل العمل على الفرع عند أي انقطاع.")
-                    Await Task.Run(Sub() VelratoActivationRuntime.SelectBranchLicenseCompany(configurationConnection, selectedRegistryKey, branchIdentity, localProfile.RememberedIdentity.SelectionDigest))
+                    Await Task.Run(Sub() SilaActivationRuntime.SelectBranchLicenseCompany(configurationConnection, selectedRegistryKey, branchIdentity, localProfile.RememberedIdentity.SelectionDigest))
                 End If
                 phase = "ربط اتصال الشركة المختارة"
                 If prepareCompanyConnectionAsync IsNot Nothing Then
@@ -693,15 +693,15 @@ Public NotInheritable Class VelratoStartupCoordinator
                 VelratoRuntimeServiceCoordinator.StopUserScope(mainForm)
                 Await VelratoRuntimeServiceCoordinator.ResetCompanyScopeAsync()
                 ' Only a move to a branch clears the licence company at this point.
-                If toLocal Then VelratoActivationRuntime.ClearLicenseCompany()
+                If toLocal Then SilaActivationRuntime.ClearLicenseCompany()
                 mainForm.PrepareForReauthentication()
                 stage = "اختيار ترخيص الشركة"
                 If toLocal Then
-                    Await Task.Run(Sub() VelratoActivationRuntime.SelectBranchLicenseCompany(configurationConnection, registryKey, identity, localProfile.RememberedIdentity.SelectionDigest))
+                    Await Task.Run(Sub() SilaActivationRuntime.SelectBranchLicenseCompany(configurationConnection, registryKey, identity, localProfile.RememberedIdentity.SelectionDigest))
                 Else
                     ' The contacted online identity is stronger than a local form read;
                     ' it must name the same company before this file remembers the branch.
-                    Await Task.Run(Sub() VelratoActivationRuntime.SelectVerifiedOnlineLicenseCompany(configurationConnection, registryKey, identity))
+                    Await Task.Run(Sub() SilaActivationRuntime.SelectVerifiedOnlineLicenseCompany(configurationConnection, registryKey, identity))
                 End If
                 stage = "فتح اتصال الشركة"
                 Await applyConnection()
@@ -741,11 +741,11 @@ Public NotInheritable Class VelratoStartupCoordinator
                 Try
                     VelratoRuntimeServiceCoordinator.StopUserScope(mainForm)
                     Await VelratoRuntimeServiceCoordinator.ResetCompanyScopeAsync()
-                    VelratoActivationRuntime.ClearLicenseCompany()
+                    SilaActivationRuntime.ClearLicenseCompany()
                     mainForm.PrepareForReauthentication()
                     Dim restoreIdentity = SilaBranchStartupIdentity.Resolve(previousCopy, configurationConnection, registryKey, False)
                     If restoreIdentity Is Nothing Then Throw New InvalidOperationException("هذا الجهاز لم يفتح الشركة والاتصال متاح بعد آخر تحديث. انتظر عودة الاتصال وافتح الشركة مرة واحدة، وبعدها يكمل العمل على الفرع عند أي انقطاع.")
-                    Await Task.Run(Sub() VelratoActivationRuntime.SelectBranchLicenseCompany(configurationConnection, registryKey, restoreIdentity, previousCopy.RememberedIdentity.SelectionDigest))
+                    Await Task.Run(Sub() SilaActivationRuntime.SelectBranchLicenseCompany(configurationConnection, registryKey, restoreIdentity, previousCopy.RememberedIdentity.SelectionDigest))
                     SilaBranchFallback.BindLocalGlobals(previousCopy, previousCopy.ConnectionString(15))
                     SilaBranchSession.PreferredBranchID = previousCopy.BranchID
                     ' A restored branch session still returns False, because the requested switch
@@ -849,12 +849,12 @@ Public NotInheritable Class VelratoStartupCoordinator
             Return False
         End If
         ' Any pending activation replacement is resumed before the first local licence read below.
-        Await Task.Run(Function() VelratoActivationRuntime.ResumePendingActivationReplacement())
+        Await Task.Run(Function() SilaActivationRuntime.ResumePendingActivationReplacement())
         Dim licenseResult As SilaLocalLicenseInitializationResult
         If VelratoConnectionSettings.LocalCopyActive Then
-            licenseResult = Await Task.Run(Function() VelratoActivationRuntime.EnsureLocalLicenseInitialized(False, Nothing, False))
+            licenseResult = Await Task.Run(Function() SilaActivationRuntime.EnsureLocalLicenseInitialized(False, Nothing, False))
         Else
-            licenseResult = VelratoActivationRuntime.EnsureLocalLicenseInitialized(False, Nothing, False)
+            licenseResult = SilaActivationRuntime.EnsureLocalLicenseInitialized(False, Nothing, False)
         End If
         If licenseResult.Status = SilaLocalLicenseInitializationStatus.Ready Then Return True
         ' A branch has no cloud to consult; its own grant can still vouch for the
@@ -868,10 +868,10 @@ Public NotInheritable Class VelratoStartupCoordinator
             VelratoOfflineDialogs.NoticeOne(mainForm, "ترخيص الشركة", unverifiable, VelratoOfflineDialogs.DialogIcon.Information)
             Return False
         End If
-        If VelratoCloudRuntime.UsesManagedEntitlement Then
+        If SilaCloudRuntime.UsesManagedEntitlement Then
             ' Renew the cloud lease before retrying the local license file.
             ' Bounded independently: an unreachable centre must not stall startup.
-            Dim renewal = VelratoCloudRuntime.RefreshAsync(CancellationToken.None)
+            Dim renewal = SilaCloudRuntime.RefreshAsync(CancellationToken.None)
             Try
                 ' WhenAny does not cancel the renewal. After 8 seconds startup carries on while
                 ' the renewal keeps running, and IsFaulted reports only a failure that has already
@@ -881,7 +881,7 @@ Public NotInheritable Class VelratoStartupCoordinator
             Catch ex As Exception
                 Trace.WriteLine("Cloud startup renewal: " & ex.GetType().Name)
             End Try
-            licenseResult = VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
+            licenseResult = SilaActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
             If licenseResult.Status = SilaLocalLicenseInitializationStatus.Ready Then Return True
             If SilaBranchStartupIdentity.MayUseGrant(licenseResult) AndAlso
                (Await TryBranchGrantAtStartup()) IsNot Nothing Then
@@ -895,25 +895,25 @@ Public NotInheritable Class VelratoStartupCoordinator
         If licenseResult.Status = SilaLocalLicenseInitializationStatus.LoadFailed OrElse
            licenseResult.Status = SilaLocalLicenseInitializationStatus.DeviceUnavailable Then
             Await Task.Delay(500)
-            licenseResult = VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
+            licenseResult = SilaActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
             If licenseResult.Status = SilaLocalLicenseInitializationStatus.Ready Then Return True
         End If
         If licenseResult.Status = SilaLocalLicenseInitializationStatus.LoadFailed OrElse
            licenseResult.Status = SilaLocalLicenseInitializationStatus.DeviceUnavailable Then
             Await Task.Delay(2000)
-            licenseResult = VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
+            licenseResult = SilaActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
             If licenseResult.Status = SilaLocalLicenseInitializationStatus.Ready Then Return True
             Await Task.Delay(5000)
-            licenseResult = VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
+            licenseResult = SilaActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
             If licenseResult.Status = SilaLocalLicenseInitializationStatus.Ready Then Return True
         End If
         ' A clock fault that the centre confirms online gets one more local try.
         If licenseResult.Status <> SilaLocalLicenseInitializationStatus.Ready AndAlso
            licenseResult.IsTransient AndAlso IsClockReason(licenseResult.ReasonCode) AndAlso
-           VelratoActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Startup, 8, Nothing).AuthorityKind = VelratoLicenseRefreshAuthorityKind.Authoritative Then
+           SilaActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Startup, 8, Nothing).AuthorityKind = VelratoLicenseRefreshAuthorityKind.Authoritative Then
             ' The online call happens only when the three earlier conditions hold, because AndAlso
             ' short-circuits.
-            Dim tamperRetry = VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
+            Dim tamperRetry = SilaActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
             If tamperRetry.Status = SilaLocalLicenseInitializationStatus.Ready Then
                 VelratoActivationLog.Note("Startup", "License", "CLOCK_REPAIRED_ONLINE", Nothing)
                 Return True
@@ -943,14 +943,14 @@ Public NotInheritable Class VelratoStartupCoordinator
            licenseResult.Status = SilaLocalLicenseInitializationStatus.DeviceVerificationRequired Then
             ' One online refresh is made. Only an authoritative answer followed by a Ready local
             ' read accepts the licence.
-            Dim refreshResult = VelratoActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Startup, 8, Nothing)
+            Dim refreshResult = SilaActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Startup, 8, Nothing)
             If refreshResult.AuthorityKind = VelratoLicenseRefreshAuthorityKind.Authoritative AndAlso
-               VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False).Status = SilaLocalLicenseInitializationStatus.Ready Then
+               SilaActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False).Status = SilaLocalLicenseInitializationStatus.Ready Then
                 Return True
             End If
             ' Report the center's definitive answer rather than the stale local
             ' status when the refresh just reported the code stopped.
-            Dim stopMessage = VelratoActivationRuntime.ShouldStopApplication(refreshResult)
+            Dim stopMessage = SilaActivationRuntime.ShouldStopApplication(refreshResult)
             ' A confirmed stop is reported as non-transient even when the local status was
             ' transient, so it gets the warning severity.
             ShowActivationNotice(mainForm, If(stopMessage, refreshResult.Message, licenseResult.Message),
@@ -974,7 +974,7 @@ Public NotInheritable Class VelratoStartupCoordinator
             activateForm.RestartApplicationAfterActivation = False
             If activateForm.ShowDialog(mainForm) <> DialogResult.OK Then Return False
         End Using
-        licenseResult = VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
+        licenseResult = SilaActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
         Return licenseResult.Status = SilaLocalLicenseInitializationStatus.Ready
     End Function
 
@@ -1027,7 +1027,7 @@ Public NotInheritable Class VelratoStartupCoordinator
         If SilaCompanyLinkState.IsLost OrElse _licenseMonitorBusy OrElse mainForm Is Nothing OrElse mainForm.IsDisposed Then Return
         _licenseMonitorBusy = True
         Dim refreshGeneration = Volatile.Read(_silentLicenseRefreshGeneration)
-        Dim licenseWork = VelratoActivationRuntime.CaptureLicenseWork()
+        Dim licenseWork = SilaActivationRuntime.CaptureLicenseWork()
         Dim refreshFailed = False
         Try
             If SilaBranchStartupIdentity.RequiresCloudGrant(VelratoConnectionSettings.LocalCopy) Then
@@ -1040,18 +1040,18 @@ Public NotInheritable Class VelratoStartupCoordinator
                 VelratoOfflineDialogs.NoticeOne(mainForm, "ترخيص الشركة", "تعذر تأكيد ترخيص هذه الشركة دون اتصال.", VelratoOfflineDialogs.DialogIcon.Information)
                 Return
             End If
-            If Not VelratoConnectionSettings.LocalCopyActive AndAlso VelratoCloudRuntime.UsesManagedEntitlement Then
+            If Not VelratoConnectionSettings.LocalCopyActive AndAlso SilaCloudRuntime.UsesManagedEntitlement Then
                 Try
-                    Await VelratoCloudRuntime.RefreshAsync(CancellationToken.None)
+                    Await SilaCloudRuntime.RefreshAsync(CancellationToken.None)
                 Catch ex As Exception
                     refreshFailed = True
                     Trace.WriteLine("Cloud lease refresh: " & ex.GetType().Name)
                 End Try
             End If
-            Dim licenseResult = Await Task.Run(Function() VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, licenseWork, True))
+            Dim licenseResult = Await Task.Run(Function() SilaActivationRuntime.EnsureLocalLicenseInitialized(True, licenseWork, True))
             ' Rechecked after the await, because the link, the form or the generation may have
             ' changed while the licence was read off the UI thread.
-            If SilaCompanyLinkState.IsLost OrElse mainForm.IsDisposed OrElse refreshGeneration <> Volatile.Read(_silentLicenseRefreshGeneration) OrElse Not VelratoActivationRuntime.IsLicenseInitializationCurrent(licenseResult) Then Return
+            If SilaCompanyLinkState.IsLost OrElse mainForm.IsDisposed OrElse refreshGeneration <> Volatile.Read(_silentLicenseRefreshGeneration) OrElse Not SilaActivationRuntime.IsLicenseInitializationCurrent(licenseResult) Then Return
             ' While a confirmed stop is pending or being handled, this pass does not act on its
             ' own reading. A pending stop is handed to the UI handler here.
             If _confirmedStop.IsPendingOrInFlight Then
@@ -1090,17 +1090,17 @@ Public NotInheritable Class VelratoStartupCoordinator
             ' A successful reading restores the 60-second interval, or keeps 15 seconds when the
             ' cloud lease refresh just failed.
             If _licenseMonitor IsNot Nothing Then _licenseMonitor.Interval = If(refreshFailed, LicenseMonitorRetryMs, LicenseMonitorIntervalMs)
-            Dim decision = VelratoActivationRuntime.EvaluateLocalLicense(Nothing)
+            Dim decision = SilaActivationRuntime.EvaluateLocalLicense(Nothing)
             ' Managed-entitlement sessions always return here, so the hourly silent refresh below
             ' applies only to other licences. Those sessions refresh the cloud lease on every pass
             ' instead.
-            If VelratoCloudRuntime.UsesManagedEntitlement Then
+            If SilaCloudRuntime.UsesManagedEntitlement Then
                 ' Warn at most once a day of a pending trial deadline.
-                Dim trialWarning = GlobalVariables.ActivationKeyCode & "|" & VelratoCloudRuntime.TrustedCloudUtc.ToString("yyyyMMdd")
+                Dim trialWarning = GlobalVariables.ActivationKeyCode & "|" & SilaCloudRuntime.TrustedCloudUtc.ToString("yyyyMMdd")
                 If decision.ShowExpiryWarning AndAlso _lastExpiryWarning <> trialWarning Then
                     _lastExpiryWarning = trialWarning
                     XtraMessageBox.Show(
-                        VelratoCloudRuntime.TrialCaption(Nothing) & vbCrLf &
+                        SilaCloudRuntime.TrialCaption(Nothing) & vbCrLf &
                         "فعّل الشركة قبل هذا الموعد للاحتفاظ ببياناتك؛ تُحذف التجربة نهائيًا عند انتهاء المدة.",
                         "تنبيه انتهاء التجربة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 End If
@@ -1108,7 +1108,7 @@ Public NotInheritable Class VelratoStartupCoordinator
             End If
             If decision.ShowExpiryWarning AndAlso String.Equals(GlobalVariables.ActivateionType, "Subscription", StringComparison.OrdinalIgnoreCase) Then
                 ' The same activation code carries the renewal once online.
-                Dim subscriptionWarning = GlobalVariables.ActivationKeyCode & "|" & GlobalVariables.ActivationExpireDate.ToString("O") & "|" & VelratoActivationRuntime.EffectiveLicenseUtc().ToString("yyyyMMdd")
+                Dim subscriptionWarning = GlobalVariables.ActivationKeyCode & "|" & GlobalVariables.ActivationExpireDate.ToString("O") & "|" & SilaActivationRuntime.EffectiveLicenseUtc().ToString("yyyyMMdd")
                 If _lastExpiryWarning <> subscriptionWarning Then
                     _lastExpiryWarning = subscriptionWarning
                     XtraMessageBox.Show(
@@ -1161,7 +1161,7 @@ Public NotInheritable Class VelratoStartupCoordinator
                 ' A successful re-activation that reads Ready restarts only the company services
                 ' and keeps the session.
                 If activateForm.ShowDialog(mainForm) = DialogResult.OK Then
-                    If VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False).Status = SilaLocalLicenseInitializationStatus.Ready Then
+                    If SilaActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False).Status = SilaLocalLicenseInitializationStatus.Ready Then
                         VelratoRuntimeServiceCoordinator.StartCompanyScope()
                         Return
                     End If
@@ -1206,18 +1206,18 @@ Public NotInheritable Class VelratoStartupCoordinator
             ' on the company being closed.
             CancelSilentLicenseRefresh()
             Await VelratoRuntimeServiceCoordinator.ResetCompanyScopeAsync()
-            VelratoActivationRuntime.ClearLicenseCompany()
+            SilaActivationRuntime.ClearLicenseCompany()
             SilaBranchFallback.EndLocalSession()
             SilaBranchFallback.ForgetOnlineSignIn()
             ' Close the company connection held by the cloud session.
-            If VelratoCloudRuntime.IsOnline Then
+            If SilaCloudRuntime.IsOnline Then
                 If OBJ.SQLconn IsNot Nothing Then
                     OBJ.SQLconn.Close()
                     ' Clearing the pool discards pooled connections to the closed company instead
                     ' of keeping them open.
                     SqlConnection.ClearPool(OBJ.SQLconn)
                 End If
-                VelratoCloudRuntime.EndSelectedCompany()
+                SilaCloudRuntime.EndSelectedCompany()
             End If
             If mainForm IsNot Nothing AndAlso Not mainForm.IsDisposed Then
                 mainForm.PrepareForReauthentication()

@@ -3,13 +3,8 @@ Imports System.Globalization
 Imports System.IO
 Imports Newtonsoft.Json.Linq
 
-Partial Public NotInheritable Class VelratoWebPrints
+Partial Public NotInheritable Class SilaWebPrints
 
-    ''' <summary>
-    ''' Sheet document types whose invoices may get a delivery note appended. All other types always
-    ''' print the invoice alone.
-    ''' </summary>
-    Private Shared ReadOnly DeliveryNoteTypes As Long()
 
     ' ===== أسماء ملفات PDF =====
 

@@ -4,18 +4,8 @@ Imports System.IO
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
-Partial Public NotInheritable Class VelratoWebRequests
+Partial Public NotInheritable Class SilaWebRequests
 
-    Private Const CountCreateKey As String = "inventory.countmemo.create"
-    Private Const ChartPermission As String = "accounting.accounts.access"
-    Private Const ImportMaxBase64Chars As Integer = 1000000
-    Private Const ImportMaxColumns As Integer = 100
-    Private Const ImportMaxCellChars As Integer = 4000
-    Private Shared ReadOnly ImportProfileKeys As String()
-    Private Shared ReadOnly ImportCommitKeys As String()
-    Private Shared ReadOnly ImportInvoiceKinds As Dictionary(Of String, Integer)
-    Private Shared ReadOnly ImportReceiptKinds As Dictionary(Of String, Integer)
-    Private Shared ReadOnly ImportLegacyAccountPermission As Dictionary(Of String, String)
 
     Private Shared Function ImportParse(c As SqlConnection, tx As SqlTransaction, user As WebUser, body As JObject) As Outcome
         Allow(body, "", "version", "client_time", "file_name", "content_base64")

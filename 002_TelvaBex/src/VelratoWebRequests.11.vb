@@ -1,12 +1,7 @@
 Imports Newtonsoft.Json.Linq
 
-Partial Public NotInheritable Class VelratoWebRequests
+Partial Public NotInheritable Class SilaWebRequests
 
-    Friend Const DesktopCardDeletedCode As String = "WEB_DESKTOP_CARD_DELETED"
-    Friend Const DesktopCardStoppedCode As String = "WEB_DESKTOP_CARD_STOPPED"
-    Friend Const DesktopCardNoRightCode As String = "WEB_DESKTOP_CARD_NO_RIGHT"
-    Friend Shared ReadOnly AccountCardFields As CardField()
-    Friend Shared ReadOnly ItemCategoryField As CardField
 
 #Region "Accounts pane cards"
 

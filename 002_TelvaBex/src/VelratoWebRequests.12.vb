@@ -4,31 +4,15 @@ Imports System.Globalization
 Imports System.Text.RegularExpressions
 Imports Newtonsoft.Json.Linq
 
-Partial Public NotInheritable Class VelratoWebRequests
+Partial Public NotInheritable Class SilaWebRequests
 
-    Friend Const OfflineDependencyCode As String = "WEB_OFFLINE_DEPENDENCY"
-    Friend Const FinancialTxnBusyCode As String = "WEB_FINANCIALTXN_BUSY"
     ' Raised while a desktop web kind runs inside the approval scope.
-    Friend Const DesktopKindRightCode As String = "WEB_DESKTOP_KIND_RIGHT"
-    Friend Const DesktopPeriodLockedCode As String = "WEB_DESKTOP_PERIOD_LOCKED"
 
     ' The branch-doc staleness marker contract, and the fixed savepoint of the
     ' desktop family leaves.
-    Friend Const BranchDocEditKind As String = "branch.doc.edit"
-    Friend Const BranchDocDeleteKind As String = "branch.doc.delete"
-    Friend Const BranchDocChangedCode As String = "WEB_DESKTOP_DOC_CHANGED"
-    Friend Const BranchDocGoneCode As String = "WEB_DESKTOP_DOC_GONE"
-    Friend Const BranchDocLaterCode As String = "WEB_DESKTOP_DOC_LATER"
-    Private Const BranchDocSavePoint As String = "VelratoBranchDoc"
-    Friend Const WorkOrderMovesCode As String = "WEB_DESKTOP_WORK_ORDER_MOVES"
-    Friend Const WorkOrderDeleteRightKey As String = "workorders.order.delete"
 
     ' The desktop edit allowlists.
-    Private Shared ReadOnly ReservationOwnColumns() As String
-    Private Shared ReadOnly WorkOrderDeleteFields() As String
 
-    Private Shared ReadOnly DesktopReservationFields() As String
-    Friend Shared ReadOnly ReservationColumns() As String
 
     ''' <summary>Branch edit/delete of a landed reservation receipt: the
     ''' desktop staff's own write admitted through the web command. The rights

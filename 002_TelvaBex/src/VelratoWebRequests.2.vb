@@ -1,17 +1,8 @@
 Imports System.Globalization
 Imports Newtonsoft.Json.Linq
 
-Partial Public NotInheritable Class VelratoWebRequests
+Partial Public NotInheritable Class SilaWebRequests
 
-    Friend Const InvoiceHeaderV2Schema As String = "invoice.header.v2"
-    ''' <summary>
-    ''' Sent to clients as max_lines.
-    ''' </summary>
-    Private Const ImportMaxDocumentRows As Integer = 200
-    Private Shared ReadOnly AutoPurchaseKinds As Integer()
-    Private Shared ReadOnly InvoiceContextFamilies As Dictionary(Of String, Integer)
-    Private Shared ReadOnly InvoiceHeaderV2Columns As Dictionary(Of String, String)
-    Private Shared ReadOnly InvoiceHeaderV2DetailFields As String()
 
     Private Shared Function CreateGeneralCard(ByVal c As SqlClient.SqlConnection,
             ByVal tx As SqlClient.SqlTransaction, ByVal user As WebUser,

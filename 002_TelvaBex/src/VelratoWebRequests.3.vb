@@ -2,7 +2,7 @@ Imports System.Globalization
 Imports System.Text.RegularExpressions
 Imports Newtonsoft.Json.Linq
 
-Partial Public NotInheritable Class VelratoWebRequests
+Partial Public NotInheritable Class SilaWebRequests
 
     ''' <summary>
     ''' A missing or null header yields an empty patch. Otherwise the entry_contract/intent envelope

@@ -3,19 +3,9 @@ Imports System.Globalization
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
-Partial Public NotInheritable Class VelratoWebRequests
+Partial Public NotInheritable Class SilaWebRequests
 
-    Private Const LockFamilyReceipt As String = "receipt"
 
-    ''' <summary>
-    ''' Each thread has its own copy and it starts False on every thread, so one request's desktop
-    ''' flag never reaches a request running on another thread.
-    ''' </summary>
-    <ThreadStatic>
-    Private Shared desktopRequestActive As Boolean
-
-    Friend Const DesktopSameAccountCode As String = "WEB_DESKTOP_SAME_ACCOUNT"
-    Friend Const DesktopCostCenterRightCode As String = "WEB_DESKTOP_COST_CENTER_RIGHT"
 
     Private Shared Function ExpiryDatesEnabled(c As SqlConnection, tx As SqlTransaction) As Boolean
         If CountOf(c, tx, "SELECT CASE WHEN COL_LENGTH(N'dbo.TblProgSetting',N'UseItemExpiryDates') IS NULL THEN 0 ELSE 1 END") = 1 Then

@@ -2,19 +2,7 @@ Imports Newtonsoft.Json.Linq
 Imports System.Data.SqlClient
 Imports System.Globalization
 
-Partial Public NotInheritable Class VelratoWebRequests
-
-    ''' <summary>
-    ''' Per-thread flag, False by default on every thread. Kind 12 receipts load only while it is
-    ''' set on the current thread.
-    ''' </summary>
-    <ThreadStatic>
-    Private Shared batchApproveActive As Boolean
-    Friend Const BranchDocLockedCode As String = "WEB_DOCUMENT_LOCKED"
-    Private Shared ReadOnly ReceiptFields As String()
-    Private Shared ReadOnly ActionFields As String()
-    Private Shared ReadOnly StockFields As String()
-    Private Shared ReadOnly StockDocumentKinds As Integer()
+Partial Public NotInheritable Class SilaWebRequests
 
     Private Shared Function IsStockDocumentRequest(c As SqlConnection, tx As SqlTransaction, body As JObject) As Boolean
         Dim value As Object = VelratoStoreRepository.Scalar(c, tx,
@@ -167,7 +155,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                 VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET DocumentWait=1 WHERE FatoraID=@d AND DocumentType=@s",
                     "@d", target.DocumentID, "@s", target.SheetID)
             Else
-                VelratoInvoiceEntryService.UnpostWebLegacyDocument(c, tx, target.SheetID, target.DocumentID, CInt(user.UserNo))
+                SilaInvoiceEntryService.UnpostWebLegacyDocument(c, tx, target.SheetID, target.DocumentID, CInt(user.UserNo))
             End If
             approveEditedDocument = True
         ElseIf requested Then
@@ -188,11 +176,11 @@ Partial Public NotInheritable Class VelratoWebRequests
             Throw New SilaWebRejection("WEB_DELETE_POSTED_IN_DESKTOP", "document_id")
         DemandInvoiceMutable(c, tx, target, False)
         DemandStamp(c, tx, "v1_core_invoice_stamp", target.SheetID, target.DocumentID, body)
-        VelratoInvoiceEntryService.DeleteWebLegacyDocument(c, tx, target.SheetID,
+        SilaInvoiceEntryService.DeleteWebLegacyDocument(c, tx, target.SheetID,
             target.DocumentID, CInt(user.UserNo), CInt(target.QaidID),
             target.Waiting OrElse IsOrderKind(target.Kind), SkipBalances(c, tx))
-        VelratoInvoiceEntryService.ApplyWebCarStateForDocument(c, tx, CInt(user.UserNo),
-            target.SheetID, target.DocumentID, VelratoInvoiceEntryService.WebCarStateMode.Deleted)
+        SilaInvoiceEntryService.ApplyWebCarStateForDocument(c, tx, CInt(user.UserNo),
+            target.SheetID, target.DocumentID, SilaInvoiceEntryService.WebCarStateMode.Deleted)
         Return New Outcome() With {.SheetID = target.SheetID, .DocumentID = target.DocumentID, .DocumentNo = target.DocumentNo, .QaidID = target.QaidID, .Posted = True}
     End Function
 
@@ -217,14 +205,14 @@ Partial Public NotInheritable Class VelratoWebRequests
         If shiftId > 0 Then _
             VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET ShiftID=@sh WHERE FatoraID=@d AND DocumentType=@s AND ISNULL(ShiftID,0)=0",
                 "@sh", shiftId, "@d", target.DocumentID, "@s", target.SheetID)
-        Dim result As VelratoInvoiceEntrySaveResult = VelratoInvoiceEntryService.ApproveWebStockDocument(
+        Dim result As VelratoInvoiceEntrySaveResult = SilaInvoiceEntryService.ApproveWebStockDocument(
             c, tx, target.SheetID, target.DocumentID, CInt(user.UserNo), user.KhazenaID)
         ' اعتماد على وثيقة محفوظة: بياناتها اعتمدت قبل الحفظ،
         ' فلا يُرفع الإقفال؛ الإقفال المخزنيّ يُحترم (تعارضٌ لزم).
         TagInvoice(c, tx, target.SheetID, target.DocumentID, dims, False)
         If target.Kind = 13 OrElse target.Kind = 18 Then
-            VelratoInvoiceEntryService.ApplyWebCarStateForDocument(c, tx, CInt(user.UserNo),
-                target.SheetID, target.DocumentID, VelratoInvoiceEntryService.WebCarStateMode.Saved)
+            SilaInvoiceEntryService.ApplyWebCarStateForDocument(c, tx, CInt(user.UserNo),
+                target.SheetID, target.DocumentID, SilaInvoiceEntryService.WebCarStateMode.Saved)
         End If
         ' The number comes from the approval result, which can differ from the draft's DocumentNo.
         Return New Outcome() With {.SheetID = target.SheetID, .DocumentID = target.DocumentID, .DocumentNo = result.DocumentNo, .QaidID = result.QaidID, .Posted = True}

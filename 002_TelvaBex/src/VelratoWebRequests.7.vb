@@ -4,22 +4,14 @@ Imports System.Security.Cryptography
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
-Partial Public NotInheritable Class VelratoWebRequests
+Partial Public NotInheritable Class SilaWebRequests
 
-    Private Const LockFamilyInvoice As String = "invoice"
-    Friend Const DesktopNegativeLineCode As String = "WEB_DESKTOP_NEGATIVE_LINE"
-    Friend Const DesktopPostingRefusedCode As String = "WEB_DESKTOP_POSTING_REFUSED"
-    Friend Const DesktopTotalsDifferCode As String = "WEB_DESKTOP_TOTALS_DIFFER"
 
 #Region " Header fields "
 
-    Private Shared ReadOnly LineRefFields As String()
 
-    Private Shared ReadOnly StockCreateFields As String()
 
-    Friend Shared ReadOnly DesktopBranchFields As String()
 
-    Private Shared ReadOnly DesktopBranchLineFields As String()
 
 #End Region
 
@@ -371,7 +363,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         End If
         RequireWebSafeLines(c, tx, user, bookRow, draft, Id(body, "document_id", "document_id", False), bookSheetID)
         AddWebGiftLines(c, tx, user, kind, bookRow, draft, nativeLineIDs, storeID, edit Is Nothing, nativeLines)
-        Dim expenses As VelratoInvoiceEntryService.WebInvoiceExpenses = ReadWebExpenses(c, tx, user, body, kind, lineArray)
+        Dim expenses As SilaInvoiceEntryService.WebInvoiceExpenses = ReadWebExpenses(c, tx, user, body, kind, lineArray)
         Dim linesTotal As Decimal = Decimal.Round(draft.Items.Sum(Function(l) l.LineTotal), 3)
         ' A discount above the line total is always refused. Otherwise the percent limit applies
         ' unless the user's limit is 100. For example, 15 off 100 is 15%, over a 10% limit.
@@ -462,12 +454,12 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim shortages As List(Of AutoPurchaseShortage) = AutoPurchaseShortages(c, tx, user, kind, bookRow, draft)
         Dim saved As VelratoInvoiceEntrySaveResult
         If edit IsNot Nothing Then
-            saved = VelratoInvoiceEntryService.ReplaceWebStockDocument(c, tx, edit.SheetID, edit.DocumentID, draft, CInt(user.UserNo), toStoreID, post, user.KhazenaID, header.Columns, If(nativeLines, nativeLineIDs, Nothing), expenses, inTransitFlag)
+            saved = SilaInvoiceEntryService.ReplaceWebStockDocument(c, tx, edit.SheetID, edit.DocumentID, draft, CInt(user.UserNo), toStoreID, post, user.KhazenaID, header.Columns, If(nativeLines, nativeLineIDs, Nothing), expenses, inTransitFlag)
             TagInvoice(c, tx, saved.DocumentType, saved.FatoraID, dims, Not editDims.IsEmpty)
         Else
             ' Creates without a review open a shift here, so the save always has one.
             Dim saveShift As Long = If(review IsNot Nothing, shiftID, OpenShift(c, tx, user, Nothing))
-            saved = VelratoInvoiceEntryService.SaveWebStockDocument(c, tx, draft, CInt(user.UserNo), saveShift, toStoreID, post, user.KhazenaID, header.Columns, expenses, inTransitFlag, effectiveDate, If(branchPatch IsNot Nothing, branchPatch.Asserted, Nothing))
+            saved = SilaInvoiceEntryService.SaveWebStockDocument(c, tx, draft, CInt(user.UserNo), saveShift, toStoreID, post, user.KhazenaID, header.Columns, expenses, inTransitFlag, effectiveDate, If(branchPatch IsNot Nothing, branchPatch.Asserted, Nothing))
             TagInvoice(c, tx, saved.DocumentType, saved.FatoraID, dims, False)
         End If
         If marbleData IsNot Nothing Then
@@ -485,7 +477,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         End If
         ' Kinds 13 and 18 update car state after saving.
         If kind = 13 OrElse kind = 18 Then
-            VelratoInvoiceEntryService.ApplyWebCarStateForDocument(c, tx, CInt(user.UserNo), saved.DocumentType, saved.FatoraID, VelratoInvoiceEntryService.WebCarStateMode.Saved)
+            SilaInvoiceEntryService.ApplyWebCarStateForDocument(c, tx, CInt(user.UserNo), saved.DocumentType, saved.FatoraID, SilaInvoiceEntryService.WebCarStateMode.Saved)
         End If
         ' The due date is computed only when the header did not set EstehqaqDate.
         If Not header.Has("EstehqaqDate") Then

@@ -3,11 +3,7 @@ Imports System.Globalization
 Imports System.Globalization.CultureInfo
 Imports Newtonsoft.Json.Linq
 
-Partial Public NotInheritable Class VelratoWebRequests
-    Private Shared ReadOnly SettlementFields() As String
-    Private Shared ReadOnly SettlementDesktopFields() As String
-    Private Shared ReadOnly ClaimMessageFields() As String
-    Private Shared ReadOnly StatementMessageFields() As String
+Partial Public NotInheritable Class SilaWebRequests
 
     Private Shared Function SaveSettlement(
         c As SqlConnection, tx As SqlTransaction, user As WebUser, body As JObject, card As Boolean,
@@ -355,7 +351,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                     c, tx, user, account, channel, isClaim, amount, currency,
                     Text(body, "message", 1000, "message"))
                 }
-                If statement Then capture.Pdf = VelratoWebPrints.RenderCapturedStatementForMessage(
+                If statement Then capture.Pdf = SilaWebPrints.RenderCapturedStatementForMessage(
                     connectionString, user.UserNo, user.Dims.SessionID, nativeStatement)
                 If statement AndAlso (capture.Pdf Is Nothing OrElse capture.Pdf.Length = 0) Then _
                     Throw New SilaWebRejection("WEB_PRINT_FAILED", "")

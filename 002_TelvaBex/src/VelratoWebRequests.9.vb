@@ -1,11 +1,7 @@
 Imports System.Globalization
 
-Partial Public NotInheritable Class VelratoWebRequests
+Partial Public NotInheritable Class SilaWebRequests
 
-    ''' <summary>
-    ''' This is the field list allowed in a first-version currency envelope.
-    ''' </summary>
-    Private Shared ReadOnly CurrencyFields As String()
 
     Private Shared Function PayloadSaleCost(ByVal c As SqlClient.SqlConnection,
                                             ByVal tx As SqlClient.SqlTransaction,

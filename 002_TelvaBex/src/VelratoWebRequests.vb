@@ -5,7 +5,7 @@ Imports System.Data.SqlClient
 Imports System.Text
 Imports Newtonsoft.Json.Linq
 
-Partial Public NotInheritable Class VelratoWebRequests
+Partial Public NotInheritable Class SilaWebRequests
 
     ''' <summary>
     ''' Replays are idempotent. An already approved sheet returns its stored result, only a Draft is

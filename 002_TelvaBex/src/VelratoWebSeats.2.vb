@@ -76,16 +76,16 @@ Public NotInheritable Class VelratoWebSeats
         If Not SilaWebAvailability.IsAvailable Then Return New VelratoWebNoSeatTransport(VelratoWebSeatRoute.NotVelrato)
 
         Try
-            If VelratoCloudRuntime.UsesManagedEntitlement Then Return New VelratoWebCloudSeatTransport
+            If SilaCloudRuntime.UsesManagedEntitlement Then Return New VelratoWebCloudSeatTransport
         Catch ex As InvalidOperationException
             Trace.WriteLine("Cloud route not ready for user seats.")
         End Try
 
-        Dim lic As SilaLicenseWork = VelratoActivationRuntime.CaptureLicenseWork()
+        Dim lic As SilaLicenseWork = SilaActivationRuntime.CaptureLicenseWork()
 
         If lic IsNot Nothing AndAlso lic.Route = SilaLicenseRoute.Grouped Then Return New VelratoWebGroupedSeatTransport
         ' نظام قديم له ترخيص مقاعد دائم.
-        If lic IsNot Nothing AndAlso lic.Route = SilaLicenseRoute.Legacy AndAlso VelratoActivationRuntime.HasPerpetualSeatLicense() Then
+        If lic IsNot Nothing AndAlso lic.Route = SilaLicenseRoute.Legacy AndAlso SilaActivationRuntime.HasPerpetualSeatLicense() Then
             Return New VelratoWebPerpetualSeatTransport
         End If
         ' نظام قديم بلا ترخيص مقاعد.

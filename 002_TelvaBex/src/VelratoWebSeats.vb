@@ -155,7 +155,7 @@ Public NotInheritable Class VelratoWebGroupedSeatTransport
         Try
             Return VelratoWebSeats.ParseDataSet(
                 action,
-                VelratoActivationRuntime.ExecuteUserSeat(action, kind, userNo, 8))
+                SilaActivationRuntime.ExecuteUserSeat(action, kind, userNo, 8))
         Catch ex As SqlException
             Dim numbers As New List(Of Integer)
             Dim marker As String = Nothing
@@ -204,7 +204,7 @@ Public NotInheritable Class VelratoWebPerpetualSeatTransport
     Public ReadOnly Property IdentityKey() As String
 
     Public Sub New()
-        Dim work As SilaLicenseWork = VelratoActivationRuntime.CaptureLicenseWork()
+        Dim work As SilaLicenseWork = SilaActivationRuntime.CaptureLicenseWork()
         ' Example: Epoch 3 with key code " ab12 " gives "perpetual|3|AB12". If no license work
         ' is captured, the epoch part is "0".
         IdentityKey = "perpetual|" &
@@ -267,7 +267,7 @@ Public NotInheritable Class VelratoWebCloudSeatTransport
         action As String, kind As String, userNo As Integer?) _
         As VelratoWebSeatResult _
         Implements ISilaWebSeatTransport.Execute
-        Dim company = VelratoCloudRuntime.SelectedCloudCompany
+        Dim company = SilaCloudRuntime.SelectedCloudCompany
         ' No request is sent without a real company id. Guid.Empty is treated the same as no
         ' company.
         If company Is Nothing OrElse
@@ -289,7 +289,7 @@ Public NotInheritable Class VelratoWebCloudSeatTransport
                     Using source =
                         New Threading.CancellationTokenSource(
                             TimeSpan.FromSeconds(20))
-                        Return VelratoCloudRuntime.RequestAsync(Of VelratoWebCloudSeatReply)(
+                        Return SilaCloudRuntime.RequestAsync(Of VelratoWebCloudSeatReply)(
                              Net.Http.HttpMethod.Post,
                              "v1/companies/" & company.CompanyId.ToString() &
                                  "/user-seats",

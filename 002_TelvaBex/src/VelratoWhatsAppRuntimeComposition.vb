@@ -34,7 +34,7 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
                     .UserMessageArabic = "هذا الإجراء يعمل مع الاتصال بالشركة."
                 }
             End If
-            Dim selectedLicense As SilaLicenseWork = VelratoActivationRuntime.CaptureLicenseWork()
+            Dim selectedLicense As SilaLicenseWork = SilaActivationRuntime.CaptureLicenseWork()
             Dim connectionString = CurrentConnectionString()
             authenticatedUser = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
             ' This is a closure, not a value. It is called once now for the access check and again
@@ -166,8 +166,8 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
     Friend Shared Function CreateOwnerEntitlement(selection As SilaLicenseWork,
                                                   authenticatedUser As Long) As Func(Of Boolean)
         Return Function()
-                   SyncLock VelratoActivationRuntime.LicensePermissionGate
-                       Return VelratoActivationRuntime.IsLicenseSelectionCurrent(selection) AndAlso
+                   SyncLock SilaActivationRuntime.LicensePermissionGate
+                       Return SilaActivationRuntime.IsLicenseSelectionCurrent(selection) AndAlso
                               VelratoWorkspaceAuthorizationService.CurrentUserNumber() = authenticatedUser AndAlso
                               GlobalVariables.FormAccess("الواتساب", False)
                    End SyncLock
@@ -189,34 +189,34 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
                 ' The factory throws WA_RESOURCE_SEAT_REQUIRED when the selection is stale or
                 ' entitlement is gone.
                 Dim acquireWork As SilaLicenseWork
-                SyncLock VelratoActivationRuntime.LicensePermissionGate
-                    If Not VelratoActivationRuntime.IsLicenseSelectionCurrent(selection) OrElse
+                SyncLock SilaActivationRuntime.LicensePermissionGate
+                    If Not SilaActivationRuntime.IsLicenseSelectionCurrent(selection) OrElse
                        Not entitlement() Then
                         Throw New InvalidOperationException("WA_RESOURCE_SEAT_REQUIRED")
                     End If
                     ' Capture inside the permission gate so a stale selection
                     ' can never acquire a resource seat.
-                    acquireWork = VelratoActivationRuntime.CaptureLicenseWork()
+                    acquireWork = SilaActivationRuntime.CaptureLicenseWork()
                 End SyncLock
                 ' Ties the seat to the exact licence work captured above. A later capture or a
                 ' lost entitlement makes every phone check return STALE_CONTEXT.
                 Dim resourceEntitled As Func(Of Boolean) =
                     Function() As Boolean
-                        SyncLock VelratoActivationRuntime.LicensePermissionGate
-                            Return entitlement() AndAlso VelratoActivationRuntime.IsLicenseWorkCurrent(acquireWork)
+                        SyncLock SilaActivationRuntime.LicensePermissionGate
+                            Return entitlement() AndAlso SilaActivationRuntime.IsLicenseWorkCurrent(acquireWork)
                         End SyncLock
                     End Function
                 Return New VelratoWhatsAppResourceAuthorization(
                     provider,
                     Function(phone As String) As String
                         If Not resourceEntitled() Then Return "STALE_CONTEXT"
-                        Dim acquired = VelratoActivationRuntime.AcquireResourceLicense(acquireWork, "WhatsApp", phone)
+                        Dim acquired = SilaActivationRuntime.AcquireResourceLicense(acquireWork, "WhatsApp", phone)
                         If acquired IsNot Nothing AndAlso acquired.Allowed Then Return Nothing
                         Return CenterDenialCode(acquired)
                     End Function,
                     Function(phone As String) As String
                         If Not resourceEntitled() Then Return "STALE_CONTEXT"
-                        Dim evaluated = VelratoActivationRuntime.EvaluateResourceLicense(acquireWork, "WhatsApp", phone)
+                        Dim evaluated = SilaActivationRuntime.EvaluateResourceLicense(acquireWork, "WhatsApp", phone)
                         If evaluated IsNot Nothing AndAlso evaluated.Allowed Then Return Nothing
                         Return CenterDenialCode(evaluated)
                     End Function,

@@ -51,16 +51,16 @@ Public Class frmActivate
         End If
         _entryCompanyName = companyName
         If company IsNot Nothing Then
-            If Not VelratoCloudRuntime.SupportsOnline OrElse Not VelratoCloudRuntime.IsReady Then
+            If Not SilaCloudRuntime.SupportsOnline OrElse Not SilaCloudRuntime.IsReady Then
                 Throw New InvalidOperationException("اختر الشركة السحابية أولًا.")
             End If
             _cloudCompanyId = company.CompanyId
-            _cloudTenantId = VelratoCloudRuntime.Profile.TenantId
-            _cloudGeneration = VelratoCloudRuntime.ActivationContextVersion
+            _cloudTenantId = SilaCloudRuntime.Profile.TenantId
+            _cloudGeneration = SilaCloudRuntime.ActivationContextVersion
             CloseApplicationOnCancel = False
             RestartApplicationAfterActivation = False
         Else
-            _entryWork = VelratoActivationRuntime.CaptureLicenseWork()
+            _entryWork = SilaActivationRuntime.CaptureLicenseWork()
         End If
         ConfigureUnifiedLayout()
     End Sub
@@ -85,14 +85,14 @@ Public Class frmActivate
             Return False
         End If
         If CloudEntry Then
-            Return VelratoCloudRuntime.IsOnline AndAlso
-                   VelratoCloudRuntime.IsReady AndAlso
-                   VelratoCloudRuntime.ActivationContextVersion = _cloudGeneration AndAlso
-                   VelratoCloudRuntime.Profile.TenantId = _cloudTenantId AndAlso
-                   VelratoCloudRuntime.Profile.Companies.Any(Function(c) c.CompanyId = _cloudCompanyId)
+            Return SilaCloudRuntime.IsOnline AndAlso
+                   SilaCloudRuntime.IsReady AndAlso
+                   SilaCloudRuntime.ActivationContextVersion = _cloudGeneration AndAlso
+                   SilaCloudRuntime.Profile.TenantId = _cloudTenantId AndAlso
+                   SilaCloudRuntime.Profile.Companies.Any(Function(c) c.CompanyId = _cloudCompanyId)
         End If
-        Return Not VelratoCloudRuntime.IsOnline AndAlso
-               VelratoActivationRuntime.IsLicenseWorkCurrent(_entryWork)
+        Return Not SilaCloudRuntime.IsOnline AndAlso
+               SilaActivationRuntime.IsLicenseWorkCurrent(_entryWork)
     End Function
 
     ''' <summary>
@@ -493,12 +493,12 @@ Public Class frmActivate
     ''' </summary>
     Private Sub ShowEntryStatus()
         If CloudEntry AndAlso EntryContextCurrent() Then
-            _entryStatus.Text = VelratoCloudRuntime.TrialCaption(
-                VelratoCloudRuntime.Profile.Companies.First(Function(c) c.CompanyId = _cloudCompanyId))
+            _entryStatus.Text = SilaCloudRuntime.TrialCaption(
+                SilaCloudRuntime.Profile.Companies.First(Function(c) c.CompanyId = _cloudCompanyId))
         ElseIf Not CloudEntry Then
             _entryStatus.Text = If(Not String.IsNullOrWhiteSpace(InitialHint) AndAlso _entryWork.Route = SilaLicenseRoute.None,
                                    InitialHint,
-                                   VelratoActivationRuntime.ActivationStatusCaption(_entryWork))
+                                   SilaActivationRuntime.ActivationStatusCaption(_entryWork))
         End If
     End Sub
 
@@ -527,11 +527,11 @@ Public Class frmActivate
     Private Function AcceptRefreshedEntryWork(result As SilaLicenseRefreshResult) As Boolean
         If IsDisposed OrElse
            Not String.Equals(_entryProduct, SystemTypeName, StringComparison.Ordinal) OrElse
-           VelratoCloudRuntime.IsOnline OrElse
+           SilaCloudRuntime.IsOnline OrElse
            result Is Nothing OrElse
            result.LicenseWork Is Nothing OrElse
-           Not VelratoActivationRuntime.IsLicenseSelectionCurrent(_entryWork) OrElse
-           Not VelratoActivationRuntime.IsLicenseWorkCurrent(result.LicenseWork) Then
+           Not SilaActivationRuntime.IsLicenseSelectionCurrent(_entryWork) OrElse
+           Not SilaActivationRuntime.IsLicenseWorkCurrent(result.LicenseWork) Then
             Return False
         End If
         _entryWork = result.LicenseWork
@@ -553,7 +553,7 @@ Public Class frmActivate
         ErrorProvider1.Clear()
         ' The serial shown is derived from the same fingerprint that activation sends. The tooltip
         ' lists the parts it is built from.
-        TextSrial.Text = SilaDeviceIdentity.DisplaySerial(VelratoActivationRuntime.GetCurrentDeviceFingerprint())
+        TextSrial.Text = SilaDeviceIdentity.DisplaySerial(SilaActivationRuntime.GetCurrentDeviceFingerprint())
         Dim identity = SilaDeviceIdentity.Current()
         If identity IsNot Nothing AndAlso _copySerial IsNot Nothing Then
             _copySerial.ToolTip = "ينسخ السيريال. مكونات البصمة: " & String.Join("+", identity.Parts)
@@ -606,18 +606,18 @@ Public Class frmActivate
     Private Sub BackgroundWorker1_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
         Try
             If _discovery.Response.Outcome = SilaGroupedOutcome.Grouped Then
-                Dim grouped = VelratoActivationRuntime.ActivateGroupedWithStatus(_discovery, _selectedBusiness)
+                Dim grouped = SilaActivationRuntime.ActivateGroupedWithStatus(_discovery, _selectedBusiness)
                 activeflg = grouped IsNot Nothing AndAlso grouped.Allowed
                 If Not activeflg Then
                     Dim groupedStatus = If(grouped Is Nothing, "", grouped.Status)
                     ' Only a BUSINESS_MISMATCH status records the locked business id. The
                     ' completion handler then shows it and copies it.
                     _lockedBusinessId = If(groupedStatus = "BUSINESS_MISMATCH",
-                                           VelratoActivationRuntime.LockedCompanyBusinessId(), Guid.Empty)
-                    ActivationErrorMessage = VelratoActivationRuntime.GroupedActivationFailureMessage(groupedStatus, _lockedBusinessId)
+                                           SilaActivationRuntime.LockedCompanyBusinessId(), Guid.Empty)
+                    ActivationErrorMessage = SilaActivationRuntime.GroupedActivationFailureMessage(groupedStatus, _lockedBusinessId)
                 End If
             Else
-                VelratoActivationRuntime.ActivateDiscoveredLegacy(_discovery,
+                SilaActivationRuntime.ActivateDiscoveredLegacy(_discovery,
                     Sub() ActivateCurrentDevice(e),
                     Function() activeflg)
             End If
@@ -637,7 +637,7 @@ Public Class frmActivate
         Try
             ActivationErrorMessage = ""
             activeflg = False
-            Dim currentFingerprint = VelratoActivationRuntime.GetCurrentDeviceFingerprint()
+            Dim currentFingerprint = SilaActivationRuntime.GetCurrentDeviceFingerprint()
             If String.IsNullOrWhiteSpace(currentFingerprint) Then
                 ActivationErrorMessage = "تعذر قراءة سيريال هذا الجهاز. أعد تشغيل البرنامج ثم أعد المحاولة."
                 Return
@@ -660,7 +660,7 @@ Public Class frmActivate
                 ' Local state is written only when the modern result is successful and its
                 ' authority decision is Executable.
                 If modernState.IsSuccessful AndAlso modernState.AuthorityDecision.Kind = VelratoActivationWriteKind.Executable Then
-                    VelratoActivationRuntime.SaveModernLicenseState(modernState, _enteredCode, _enteredOwner, UserInfo.Machine_Serial.Value(), True)
+                    SilaActivationRuntime.SaveModernLicenseState(modernState, _enteredCode, _enteredOwner, UserInfo.Machine_Serial.Value(), True)
                     If Not String.IsNullOrWhiteSpace(_enteredOwner) Then
                         modernService.TryRegisterActivationIdentity(My.Settings.ApplicationName_, _enteredCode, UserInfo.Machine_Serial.Value(), _enteredOwner)
                     End If
@@ -691,7 +691,7 @@ Public Class frmActivate
                 Return
             End If
 
-            If Not VelratoActivationRuntime.IsLegacyCodeUnlinkedOnline(_enteredCode.Trim(), currentFingerprint, Convert.ToString(My.Settings.ApplicationName_).Trim()) Then
+            If Not SilaActivationRuntime.IsLegacyCodeUnlinkedOnline(_enteredCode.Trim(), currentFingerprint, Convert.ToString(My.Settings.ApplicationName_).Trim()) Then
                 ActivationErrorMessage = "هذا الكود مرتبط بجهاز آخر أو باشتراك. تواصل مع سيلا؛ لم يتغير التفعيل الحالي."
                 Return
             End If
@@ -704,7 +704,7 @@ Public Class frmActivate
             ' recovery for this fingerprint succeeds; otherwise it is reported as used on another
             ' device.
             If Sec_Ref.Check_IS_Key_Available(_enteredCode, My.Settings.ApplicationName_) Then
-                If VelratoActivationRuntime.TryRecoverLegacyActivation(_enteredCode.Trim(), currentFingerprint, Convert.ToString(My.Settings.ApplicationName_).Trim(), True) Then
+                If SilaActivationRuntime.TryRecoverLegacyActivation(_enteredCode.Trim(), currentFingerprint, Convert.ToString(My.Settings.ApplicationName_).Trim(), True) Then
                     activeflg = True
                     Return
                 End If
@@ -763,7 +763,7 @@ Public Class frmActivate
                     }
                     ' Inside the replacement transaction, the server row is marked first. Local
                     ' data is then saved with database UTC time rather than the local clock.
-                    VelratoActivationRuntime.ExecuteActivationReplacementTransaction(
+                    SilaActivationRuntime.ExecuteActivationReplacementTransaction(
                         Sub()
                             VelratoLegacyActivationWriter.MarkActivated(Sec_Ref.OnlineServerConn, writeRequest)
                             Dim databaseNow As Date
@@ -786,7 +786,7 @@ Public Class frmActivate
                             ' If the saved licence cannot be loaded, this throws
                             ' InvalidOperationException. Its message reaches the user through the
                             ' catch below.
-                            If VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False).Status <> VelratoLicenseWorkStatus.Success Then
+                            If SilaActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False).Status <> VelratoLicenseWorkStatus.Success Then
                                 Throw New InvalidOperationException("تعذر اعتماد بيانات التفعيل المحلية بعد حفظها بصورة موثوقة.")
                             End If
                         End Sub)
@@ -909,7 +909,7 @@ Public Class frmActivate
     ''' was allowed but cleanup is pending.
     ''' </summary>
     Private Sub ShowReplacementResult(result As SilaActivationReplacementResult)
-        Dim message = VelratoActivationRuntime.ReplacementOutcomeMessage(result)
+        Dim message = SilaActivationRuntime.ReplacementOutcomeMessage(result)
         _entryStatus.Text = message
         If result.Allowed AndAlso Not result.CleanupPending Then
             Dim args As New DevExpress.XtraEditors.XtraMessageBoxArgs() With {
@@ -930,7 +930,7 @@ Public Class frmActivate
                 VelratoFailureDiagnostics.ActivationFailure(result.Status, result.Failure),
                 "Activation.Replacement",
                 Me,
-                VelratoActivationRuntime.ReplacementDiagnosticCode(result),
+                SilaActivationRuntime.ReplacementDiagnosticCode(result),
                 If(result.Allowed, MessageBoxIcon.Information, MessageBoxIcon.Warning),
                 "")
         End If
@@ -969,7 +969,7 @@ Public Class frmActivate
     ''' </summary>
     Private Sub UpdateEntryActions()
         Dim busy = _cloudBusy OrElse _discoveryBusy OrElse _suspendInProgress OrElse _supportOpening OrElse BackgroundWorker1.IsBusy
-        SimpleButton4.Enabled = Not busy AndAlso (CloudEntry OrElse SystemTypeName = VelratoName OrElse Not VelratoActivationRuntime.IsActivationResetPending)
+        SimpleButton4.Enabled = Not busy AndAlso (CloudEntry OrElse SystemTypeName = VelratoName OrElse Not SilaActivationRuntime.IsActivationResetPending)
         BtnDeleteLicense.Enabled = Not busy AndAlso Not CloudEntry
         SimpleButton3.Enabled = Not busy
         BtnSupport.Enabled = Not busy
@@ -1040,7 +1040,7 @@ Public Class frmActivate
         If String.IsNullOrWhiteSpace(GlobalVariables.ActivationKeyCode) OrElse
            String.IsNullOrWhiteSpace(GlobalVariables.MachineSerial) Then
             Try
-                VelratoActivationRuntime.LoadLocalLicense(True)
+                SilaActivationRuntime.LoadLocalLicense(True)
             Catch ex As Exception
                 Trace.WriteLine("Activation support identity recovery failed. ErrorType=" & ex.GetType().Name)
             End Try
@@ -1148,8 +1148,8 @@ Public Class frmActivate
         UpdateEntryActions()
         _entryStatus.Text = "جارٍ التحقق من الكود…"
         Try
-            Using cloudUse = VelratoCloudRuntime.BeginActivationInteraction(Me)
-                Await VelratoCloudRuntime.PromoteAsync(_cloudCompanyId, txtonlinekey.Text, TXTPASSWORD.Text, _entryCancellation.Token)
+            Using cloudUse = SilaCloudRuntime.BeginActivationInteraction(Me)
+                Await SilaCloudRuntime.PromoteAsync(_cloudCompanyId, txtonlinekey.Text, TXTPASSWORD.Text, _entryCancellation.Token)
             End Using
             If Not EntryContextCurrent() Then
                 Throw New OperationCanceledException()
@@ -1195,7 +1195,7 @@ Public Class frmActivate
         Try
             ' The repair runs off the UI thread, and its result is applied only if the context has
             ' not moved.
-            Dim result = Await Task.Run(Function() VelratoActivationRuntime.RepairThisDevice(_entryWork))
+            Dim result = Await Task.Run(Function() SilaActivationRuntime.RepairThisDevice(_entryWork))
             If AcceptRefreshedEntryWork(result) Then
                 _entryStatus.Text = result.Message
             End If
@@ -1222,14 +1222,14 @@ Public Class frmActivate
         UpdateEntryActions()
         Try
             If CloudEntry Then
-                Await VelratoCloudRuntime.RefreshAsync(_entryCancellation.Token)
+                Await SilaCloudRuntime.RefreshAsync(_entryCancellation.Token)
                 If EntryContextCurrent() Then
                     ShowEntryStatus()
                 End If
             Else
                 ' Only Refreshed or Unchanged results reload the status caption. Other results
                 ' show just their message.
-                Dim refreshed = Await Task.Run(Function() VelratoActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Manual, 8, _entryWork))
+                Dim refreshed = Await Task.Run(Function() SilaActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Manual, 8, _entryWork))
                 If AcceptRefreshedEntryWork(refreshed) Then
                     _entryStatus.Text = refreshed.Message
                     If refreshed.Status = SilaLicenseRefreshStatus.Refreshed OrElse
@@ -1256,7 +1256,7 @@ Public Class frmActivate
         ' The same reset-pending rule as UpdateEntryActions, checked again because Enter and
         ' PerformClick bypass the Enabled state.
         If _cloudBusy OrElse _discoveryBusy OrElse _suspendInProgress OrElse _supportOpening OrElse BackgroundWorker1.IsBusy OrElse
-           (Not CloudEntry AndAlso SystemTypeName <> VelratoName AndAlso VelratoActivationRuntime.IsActivationResetPending) Then
+           (Not CloudEntry AndAlso SystemTypeName <> VelratoName AndAlso SilaActivationRuntime.IsActivationResetPending) Then
             Return
         End If
         If Not EntryContextCurrent() Then
@@ -1265,7 +1265,7 @@ Public Class frmActivate
         End If
         If repair AndAlso String.IsNullOrWhiteSpace(txtonlinekey.Text) Then
             ' An empty key box is filled from the saved code only when repairing.
-            txtonlinekey.Text = Await Task.Run(Function() VelratoActivationRuntime.SavedCodeForRepair(_entryWork))
+            txtonlinekey.Text = Await Task.Run(Function() SilaActivationRuntime.SavedCodeForRepair(_entryWork))
         End If
         If String.IsNullOrWhiteSpace(txtonlinekey.Text) Then
             ErrorProvider1.SetError(txtonlinekey, "أدخل كود التفعيل")
@@ -1290,10 +1290,10 @@ Public Class frmActivate
         Try
             UpdateEntryActions()
             ' Network work runs off the UI thread.
-            _discovery = Await Task.Run(Function() VelratoActivationRuntime.DiscoverActivation(work, _enteredCode, _enteredPassword))
+            _discovery = Await Task.Run(Function() SilaActivationRuntime.DiscoverActivation(work, _enteredCode, _enteredPassword))
             ' Each await is followed by this check against the captured work. If the licence
             ' changed during the network call, the attempt is abandoned without a message.
-            If Not VelratoActivationRuntime.IsLicenseWorkCurrent(work) Then
+            If Not SilaActivationRuntime.IsLicenseWorkCurrent(work) Then
                 Return
             End If
             If _discovery.Response.Outcome = SilaGroupedOutcome.Grouped Then
@@ -1313,7 +1313,7 @@ Public Class frmActivate
                             Await Task.Run(Function() VelratoCompanyBusinessRegistry.ContainsAnyBusiness(
                                 groupedRecoveryConnection,
                                 _discovery.Response.Businesses.Select(Function(b) b.BusinessId)))
-                        If Not VelratoActivationRuntime.IsLicenseWorkCurrent(work) Then
+                        If Not SilaActivationRuntime.IsLicenseWorkCurrent(work) Then
                             Return
                         End If
                         If businessExists Then
@@ -1383,8 +1383,8 @@ Public Class frmActivate
                 Dim deletedDiscovery = _discovery
                 ' The discovery is held in a local so the background lambda does not see a later
                 ' reassignment of _discovery. The work is rechecked after the await.
-                If Not Await Task.Run(Function() VelratoActivationRuntime.IsCompanySubscriptionDeleted(deletedDiscovery)) OrElse
-                   Not VelratoActivationRuntime.IsLicenseWorkCurrent(work) Then
+                If Not Await Task.Run(Function() SilaActivationRuntime.IsCompanySubscriptionDeleted(deletedDiscovery)) OrElse
+                   Not SilaActivationRuntime.IsLicenseWorkCurrent(work) Then
                     DevExpress.XtraEditors.XtraMessageBox.Show(Me,
                         VelratoGroupedActivationService.DiscoveryFailureMessage(_discovery.Response, True),
                         "التفعيل")
@@ -1396,7 +1396,7 @@ Public Class frmActivate
                     "التفعيل", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) <> DialogResult.Yes Then
                     Return
                 End If
-                Dim releasedWork = Await Task.Run(Function() VelratoActivationRuntime.ReleaseCompanyFromDeletedSubscription(deletedDiscovery))
+                Dim releasedWork = Await Task.Run(Function() SilaActivationRuntime.ReleaseCompanyFromDeletedSubscription(deletedDiscovery))
                 If releasedWork Is Nothing Then
                     DevExpress.XtraEditors.XtraMessageBox.Show(Me,
                         "تعذر تحويل الشركة الآن. أغلق شاشة التفعيل وافتحها من جديد ثم أعد المحاولة بنفس الكود.",
@@ -1407,8 +1407,8 @@ Public Class frmActivate
                 work = releasedWork
                 ' After release, the code is discovered again against the new work. It must still
                 ' be ungrouped, or the switch stops there.
-                _discovery = Await Task.Run(Function() VelratoActivationRuntime.DiscoverActivation(releasedWork, _enteredCode, _enteredPassword))
-                If Not (VelratoActivationRuntime.IsLicenseWorkCurrent(releasedWork) AndAlso
+                _discovery = Await Task.Run(Function() SilaActivationRuntime.DiscoverActivation(releasedWork, _enteredCode, _enteredPassword))
+                If Not (SilaActivationRuntime.IsLicenseWorkCurrent(releasedWork) AndAlso
                         _discovery.Response.Outcome = SilaGroupedOutcome.Ungrouped) Then
                     DevExpress.XtraEditors.XtraMessageBox.Show(Me,
                         VelratoGroupedActivationService.DiscoveryFailureMessage(_discovery.Response, False),
@@ -1433,8 +1433,8 @@ Public Class frmActivate
             If SystemTypeName = VelratoName Then
                 ' The code is validated before any confirmation or cleanup is offered.
                 _entryStatus.Text = "جارٍ التحقق من الكود وبيانات التفعيل السابقة…"
-                Dim plan = Await Task.Run(Function() VelratoActivationRuntime.PrepareActivationReplacement(_discovery, _selectedBusiness))
-                If Not VelratoActivationRuntime.IsLicenseWorkCurrent(work) Then
+                Dim plan = Await Task.Run(Function() SilaActivationRuntime.PrepareActivationReplacement(_discovery, _selectedBusiness))
+                If Not SilaActivationRuntime.IsLicenseWorkCurrent(work) Then
                     Return
                 End If
                 ' A key the replacement preflight rejects as INVALID_KEY can still be a legacy
@@ -1443,10 +1443,10 @@ Public Class frmActivate
                 ' instead.
                 Dim legacyReplacement = plan.Preflight.ResultCode = "INVALID_KEY" AndAlso
                     (work.Route = SilaLicenseRoute.Legacy OrElse work.Route = SilaLicenseRoute.NoCompany) AndAlso
-                    Await Task.Run(Function() VelratoActivationRuntime.IsLegacyCodeUnlinkedOnline(_enteredCode, VelratoActivationRuntime.GetCurrentDeviceFingerprint(), "TelvaBex"))
+                    Await Task.Run(Function() SilaActivationRuntime.IsLegacyCodeUnlinkedOnline(_enteredCode, SilaActivationRuntime.GetCurrentDeviceFingerprint(), "TelvaBex"))
                 If legacyReplacement Then
                     ' An unlinked legacy code goes through the ordinary legacy activation.
-                    If VelratoActivationRuntime.PeekStoredActivation() AndAlso Not ConfirmActivationReplacement() Then
+                    If SilaActivationRuntime.PeekStoredActivation() AndAlso Not ConfirmActivationReplacement() Then
                         Return
                     End If
                     BackgroundWorker1.RunWorkerAsync()
@@ -1463,7 +1463,7 @@ Public Class frmActivate
                     Return
                 End If
                 _entryStatus.Text = "جارٍ حفظ التفعيل وتنظيف البيانات السابقة…"
-                Dim result = Await Task.Run(Function() VelratoActivationRuntime.ExecuteActivationReplacement(plan, _enteredOwner))
+                Dim result = Await Task.Run(Function() SilaActivationRuntime.ExecuteActivationReplacement(plan, _enteredOwner))
                 ' The new work is adopted whenever one is returned, even if the replacement did
                 ' not succeed.
                 If result.Work IsNot Nothing Then

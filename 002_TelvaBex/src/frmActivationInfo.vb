@@ -28,7 +28,7 @@ Public Class frmActivationInfo
     Public Sub calRemainTrailPeriod()
 
         LBLEXPIREDATE.Text = GlobalVariables.ActivationExpireDate.ToString("dd/MM/yyyy")
-        Dim effectiveUtc As DateTime = VelratoActivationRuntime.EffectiveLicenseUtc()
+        Dim effectiveUtc As DateTime = SilaActivationRuntime.EffectiveLicenseUtc()
         ' Remaining time counts from the runtime's effective licence clock in UTC, not from the
         ' local Now.
         Dim remainingText As String = FormatRemaining(GlobalVariables.ActivationExpireDate.ToUniversalTime() - effectiveUtc)
@@ -196,7 +196,7 @@ Public Class frmActivationInfo
 
         ' Runs on the worker thread and must not touch controls. The licence work passed in was
         ' captured on the UI thread.
-        RefreshResult = VelratoActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Manual, 8, TryCast(e.Argument, SilaLicenseWork))
+        RefreshResult = SilaActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Manual, 8, TryCast(e.Argument, SilaLicenseWork))
         e.Result = RefreshResult
     End Sub
 
@@ -249,21 +249,21 @@ Public Class frmActivationInfo
 
     Private Sub SimpleButton1_Click(sender As Object, e As EventArgs) Handles SimpleButton1.Click
         ' With no licence route (no company chosen) there is nothing to refresh.
-        If VelratoActivationRuntime.CaptureLicenseWork().Route = LicenseWorkRoute.None Then Return
-        If _suspendInProgress OrElse VelratoActivationRuntime.IsActivationResetPending OrElse BackgroundWorker1.IsBusy Then Return
+        If SilaActivationRuntime.CaptureLicenseWork().Route = LicenseWorkRoute.None Then Return
+        If _suspendInProgress OrElse SilaActivationRuntime.IsActivationResetPending OrElse BackgroundWorker1.IsBusy Then Return
 
         ProgressPanel1.Visible = True
         SimpleButton1.Enabled = False
         BtnSuspend.Enabled = False
         If Not BackgroundWorker1.IsBusy Then
-            BackgroundWorker1.RunWorkerAsync(VelratoActivationRuntime.CaptureLicenseWork())
+            BackgroundWorker1.RunWorkerAsync(SilaActivationRuntime.CaptureLicenseWork())
         End If
     End Sub
 
     Private Sub UpdateLicenseStatus()
-        If VelratoActivationRuntime.CaptureLicenseWork().Route = LicenseWorkRoute.None Then
+        If SilaActivationRuntime.CaptureLicenseWork().Route = LicenseWorkRoute.None Then
             ' Without a route, status explains what to do and every action stays disabled.
-            LBLACTIVATIONSTATUS.Text = If(VelratoActivationRuntime.PeekStoredActivation(), "توجد بيانات تفعيل محفوظة — اختر الشركة للتحقق.", "اختر الشركة أولًا، أو أدخل كود جهاز جديد.")
+            LBLACTIVATIONSTATUS.Text = If(SilaActivationRuntime.PeekStoredActivation(), "توجد بيانات تفعيل محفوظة — اختر الشركة للتحقق.", "اختر الشركة أولًا، أو أدخل كود جهاز جديد.")
             SimpleButton1.Enabled = False
             BtnSuspend.Enabled = False
             Timer1.Enabled = False
@@ -274,13 +274,13 @@ Public Class frmActivationInfo
             calRemainTrailPeriod()
         End If
 
-        Dim decision = VelratoActivationRuntime.EvaluateLocalLicense(Nothing)
+        Dim decision = SilaActivationRuntime.EvaluateLocalLicense(Nothing)
         ' Order matters: a pending reset outranks everything, then an uninitialised store, then an
         ' allowed licence, then a confirmed stop or expiry, and only then the offline grace
         ' message.
-        If VelratoActivationRuntime.IsActivationResetPending Then
+        If SilaActivationRuntime.IsActivationResetPending Then
             LBLACTIVATIONSTATUS.Text = "حذف محلي غير مكتمل — أعد المحاولة"
-        ElseIf Not VelratoActivationRuntime.IsLocalLicenseInitialized Then
+        ElseIf Not SilaActivationRuntime.IsLocalLicenseInitialized Then
             LBLACTIVATIONSTATUS.Text = "غير مفعّل"
         ElseIf decision.IsAllowed Then
             LBLACTIVATIONSTATUS.Text = "مفعّل"
@@ -292,17 +292,17 @@ Public Class frmActivationInfo
 
         ' Refresh stays disabled while a reset is pending, but suspend does not check that flag,
         ' so deactivation remains available then.
-        SimpleButton1.Enabled = Not _suspendInProgress AndAlso Not BackgroundWorker1.IsBusy AndAlso Not VelratoActivationRuntime.IsActivationResetPending
+        SimpleButton1.Enabled = Not _suspendInProgress AndAlso Not BackgroundWorker1.IsBusy AndAlso Not SilaActivationRuntime.IsActivationResetPending
         BtnSuspend.Enabled = Not _suspendInProgress AndAlso Not BackgroundWorker1.IsBusy
     End Sub
 
     Private Function IsConfirmedStop() As Boolean
-        Dim result = VelratoActivationRuntime.LastRefreshResult
+        Dim result = SilaActivationRuntime.LastRefreshResult
         Return result IsNot Nothing AndAlso result.AuthorityKind = SilaLicenseAuthorityKind.AuthoritativeStop
     End Function
 
     Private Function StopReasonText(decision As LicenseRuntimeDecision) As String
-        Dim result = VelratoActivationRuntime.LastRefreshResult
+        Dim result = SilaActivationRuntime.LastRefreshResult
         Dim code = If(result Is Nothing, "", If(result.ResultCode, "").Trim())
         ' Precedence: the server result code, then EXPIRED when the local decision says so,
         ' otherwise STOPPED.
@@ -329,7 +329,7 @@ Public Class frmActivationInfo
         If _suspendInProgress OrElse BackgroundWorker1.IsBusy Then Return
         Dim lines As New List(Of String)
         lines.Add(SilaDeviceIdentity.SupportReport())
-        lines.Add("عدد مجلدات التفعيل: " & VelratoActivationRuntime.StoredActivationRootCount().ToString())
+        lines.Add("عدد مجلدات التفعيل: " & SilaActivationRuntime.StoredActivationRootCount().ToString())
         ' Only the last 40 lines of the activation log are included.
         Dim recentLogLines = VelratoActivationLog.ReadTailLines(40)
         If recentLogLines.Length > 0 Then
@@ -374,7 +374,7 @@ Public Class frmActivationInfo
     End Sub
 
     Private Async Sub BtnSuspend_Click(sender As Object, e As EventArgs) Handles BtnSuspend.Click
-        If VelratoActivationRuntime.CaptureLicenseWork().Route = LicenseWorkRoute.None _
+        If SilaActivationRuntime.CaptureLicenseWork().Route = LicenseWorkRoute.None _
                 OrElse _suspendInProgress OrElse BackgroundWorker1.IsBusy Then Return
         ' Set before the first Await so that repeated clicks, the refresh button and closing the
         ' form are all blocked until the confirmation finishes.
@@ -403,7 +403,7 @@ Public Class frmActivationInfo
 
         ' This runs even after the form has closed, so a local deletion left unfinished is still
         ' passed on at startup.
-        If VelratoActivationRuntime.IsActivationResetPending Then
+        If SilaActivationRuntime.IsActivationResetPending Then
             VelratoStartupCoordinator.HandleLocalActivationCleared()
         End If
     End Sub

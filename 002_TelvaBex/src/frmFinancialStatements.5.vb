@@ -32,7 +32,7 @@ Partial Public Class FrmFinancialStatements
                 ' ends on December 31 of that year.
                 initialEnd = initialStart.AddYears(1).AddDays(-1)
                 Dim initialResult = Await Task.Run(Function()
-                                                       Return VelratoFinancialStatementsService.EnsureInitialJournalPeriod(initialStart, initialEnd)
+                                                       Return SilaFinancialStatementsService.EnsureInitialJournalPeriod(initialStart, initialEnd)
                                                    End Function)
 
                 If Not initialResult.Success Then Throw New Exception(initialResult.Message)
@@ -76,7 +76,7 @@ Partial Public Class FrmFinancialStatements
                 Return
             End If
             If SingleBranchSelected() Then
-                _currentRequest = VelratoFinancialStatementsService.GetRequestForPeriod(periodID)
+                _currentRequest = SilaFinancialStatementsService.GetRequestForPeriod(periodID)
                 If _currentRequest Is Nothing Then Throw New Exception("تعذر قراءة الفترة المالية.")
                 ' Index 1 shows amounts in thousands. Any other index shows them unscaled.
                 _currentRequest.DisplayScale = If(DisplayScaleName.SelectedIndex = 1, 1000D, 1D)
@@ -87,7 +87,7 @@ Partial Public Class FrmFinancialStatements
                 Dim request = _currentRequest
                 Dim scope = Nothing
                 Dim scopedResult = Await Task.Run(Function()
-                                                      Return VelratoFinancialStatementsService.GetStatementPackageScoped(
+                                                      Return SilaFinancialStatementsService.GetStatementPackageScoped(
                                                           request, selectedBranch, connectionString, _Lang, scope)
                                                   End Function)
                 If scopedResult.State = VelratoFinancialScopedReadState.Available AndAlso scopedResult.Package IsNot Nothing Then
@@ -109,11 +109,11 @@ Partial Public Class FrmFinancialStatements
             ' A selected issue shows its approved package instead of live figures.
             If issueID <> 0 Then
                 _currentPackage = Await Task.Run(Function()
-                                                 Return VelratoFinancialStatementsService.GetIssuePackageForPeriod(periodID, issueID, _Lang)
+                                                 Return SilaFinancialStatementsService.GetIssuePackageForPeriod(periodID, issueID, _Lang)
                                                  End Function)
-                _currentRequest = VelratoFinancialStatementsService.GetRequestForPeriod(periodID)
+                _currentRequest = SilaFinancialStatementsService.GetRequestForPeriod(periodID)
             Else
-                _currentRequest = VelratoFinancialStatementsService.GetRequestForPeriod(periodID)
+                _currentRequest = SilaFinancialStatementsService.GetRequestForPeriod(periodID)
                 If _currentRequest Is Nothing Then Throw New Exception("تعذر قراءة الفترة المالية.")
                 _currentRequest.DisplayScale = If(DisplayScaleName.SelectedIndex = 1, 1000D, 1D)
                 _currentPackage = Await Task.Run(Function() GetStatementPackage)
