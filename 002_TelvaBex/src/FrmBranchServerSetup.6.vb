@@ -19,7 +19,7 @@ Partial Public Class FrmBranchServerSetup
 
         If ServerName.Text.Trim() = String.Empty Then
             ' With no server name, an empty set of facts is evaluated and nothing is contacted.
-            _report = VelratoBranchServerMachine.Evaluate(New SilaBranchMachineFacts(), 0, 0, 0)
+            _report = VelratoBranchServerMachine.Evaluate(New VelratoBranchMachineFacts(), 0, 0, 0)
         Else
             ' The lambda captures locals, so later changes to the form fields do not reach the
             ' running check.
@@ -142,14 +142,14 @@ Partial Public Class FrmBranchServerSetup
             End If
         End If
 
-        Dim facts As SilaBranchMachineFacts = If(_report Is Nothing, Nothing, _report.Facts)
+        Dim facts As VelratoBranchMachineFacts = If(_report Is Nothing, Nothing, _report.Facts)
         Dim connected = facts IsNot Nothing AndAlso facts.Connected
         If installerPath = String.Empty AndAlso Not connected Then
             Notice("لم يُعثر على ملف تثبيت SQL Server. ضع الفلاشة التي عليها الملف أو اخترْه بالزر.", True)
             Return
         End If
 
-        Dim plan As New SilaBranchPreparePlan() With {
+        Dim plan As New VelratoBranchPreparePlan() With {
             .InstallerFile = installerPath,
             .WindowsAdministrator = WindowsIdentity.GetCurrent().Name
         }

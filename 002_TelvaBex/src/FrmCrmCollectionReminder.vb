@@ -154,7 +154,7 @@ Public Class FrmCrmCollectionReminder
                     .Message = debtRowModel.SMS_CustomMessage
                 }
             }
-            Dim prepared As SilaWhatsAppDebtPreparation = SilaWhatsAppDebtClaimService.Prepare(SilaWhatsAppDebtClaimService.CreatePreview(previewItems))
+            Dim prepared As VelratoWhatsAppDebtPreparation = VelratoWhatsAppDebtClaimService.Prepare(VelratoWhatsAppDebtClaimService.CreatePreview(previewItems))
             ' Prepare may drop the item, in which case nothing is queued and no error is raised.
             If prepared.Eligible.Count = 0 Then
                 Return "لا مطالبة واتساب مؤهلة (رقم غير صالح أو بلا موافقة تواصل موثقة)."

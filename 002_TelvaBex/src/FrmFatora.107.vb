@@ -186,7 +186,7 @@ Partial Public Class FrmFatora
             End If
 
             Dim headerRow As DataRow = header.Rows(0)
-            Dim wages As New SilaMarbleWagesSheetHeader With {
+            Dim wages As New VelratoMarbleWagesSheetHeader With {
                 .InvoiceNumber = GetPrintText(headerRow, "InvoiceNumber", ""),
                 .InvoiceDate = GetPrintDateText(headerRow, "InvoiceDate", CStr(sysDate)),
                 .CustomerName = GetPrintText(headerRow, "CustomerName", ""),

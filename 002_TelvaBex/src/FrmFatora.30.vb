@@ -271,7 +271,7 @@ Partial Public Class FrmFatora
 
         Dim recordContext As VelratoPermissionContext = Nothing
         ' A header row that cannot produce a permission record denies printing.
-        If Not VelratoInvoicePrintRecordContext.TryCreate(
+        If Not SilaInvoicePrintRecordContext.TryCreate(
             row,
             context.Journal.FatoraID,
             context.Journal.DocumentType,

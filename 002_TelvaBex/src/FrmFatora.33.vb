@@ -176,7 +176,7 @@ Partial Public Class FrmFatora
             ' When order entry is enabled, an order link is required except on document types 17
             ' and 18. Users with SkipFatoraGarmetra 0 are blocked. Others are asked, and answering Yes
             ' stops so the order can be entered first.
-            If VelratoLegacyOrderLink.UiVisible AndAlso ProgDr("EnterFatoraGarmetra") = 1 And
+            If SilaLegacyOrderLink.UiVisible AndAlso ProgDr("EnterFatoraGarmetra") = 1 And
                (DocumentType_Sheet <> 17 And DocumentType_Sheet <> 18) And OBJ.ToDec(OBJ.ToDec(FatoraGarmetraPayShraID.Text)) = 0 Then
                 Dim FatoraGarmetraPayShraType_ = FatoraGarmetraPayShraType.Text
                 If FatoraGarmetraPayShraType_ = "" Then FatoraGarmetraPayShraType_ = "أمر بيع/ شراء"
@@ -483,7 +483,7 @@ Partial Public Class FrmFatora
                     Dim ApprovePosting = Stopwatch.StartNew()
                     If Not RefreshInvoiceCommissionsBeforePosting() Then Return False
                     ApprovePosting.Stop()
-                    VelratoWorkspacePerformanceTrace.Write(
+                    SilaWorkspacePerformanceTrace.Write(
                         "invoice.approve.commissions",
                         "FrmFatora",
                         "elapsedMs=" & ApprovePosting.ElapsedMilliseconds.ToString(CultureInfo.InvariantCulture))
@@ -508,14 +508,14 @@ Partial Public Class FrmFatora
                     Dim headerTrace = Stopwatch.StartNew()
                     EditTblFatora(0, True)
                     headerTrace.Stop()
-                    VelratoWorkspacePerformanceTrace.Write(
+                    SilaWorkspacePerformanceTrace.Write(
                         "invoice.approve.header",
                         "FrmFatora",
                         "elapsedMs=" & headerTrace.ElapsedMilliseconds.ToString(CultureInfo.InvariantCulture))
                     Dim journalTrace = Stopwatch.StartNew()
                     SaveTblQaid()
                     journalTrace.Stop()
-                    VelratoWorkspacePerformanceTrace.Write(
+                    SilaWorkspacePerformanceTrace.Write(
                         "invoice.approve.journal",
                         "FrmFatora",
                         "elapsedMs=" & journalTrace.ElapsedMilliseconds.ToString(CultureInfo.InvariantCulture))

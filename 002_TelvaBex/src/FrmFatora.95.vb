@@ -137,7 +137,7 @@ Partial Public Class FrmFatora
             End If
             Dim headerRow = header.Rows(0)
 
-            Dim reportHeader As New SilaMarbleReportHeader With {
+            Dim reportHeader As New VelratoMarbleReportHeader With {
                 .InvoiceNumber = GetPrintText(headerRow, "InvoiceNumber", ""),
                 .InvoiceDate = GetPrintDateText(headerRow, "InvoiceDate", CStr(printInvoiceDateFormat)),
                 .CustomerName = GetPrintText(headerRow, "CustomerName", ""),

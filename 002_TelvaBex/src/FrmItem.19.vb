@@ -108,7 +108,7 @@ Partial Public Class FrmItem
         ' while one runs.
         BtnSave_Dameg.Enabled = False
         Try
-            VelratoItemMergeService.Merge(ItemMasterConnectionString, SourceID, TargetID, OBJ.ToDec(User), Nothing)
+            SilaItemMergeService.Merge(ItemMasterConnectionString, SourceID, TargetID, OBJ.ToDec(User), Nothing)
             XtraMessageBox.Show("تم دمج الصنفين وحفظ الباركودات والوحدات بنجاح.", "الدمج", MessageBoxButtons.OK, MessageBoxIcon.Information)
             BtnNew_Dameg_Click(Nothing, Nothing)
             ' The grid is reloaded with no condition, which also drops the below-cost filter.
@@ -248,7 +248,7 @@ Partial Public Class FrmItem
         If VelratoStoreAvailability.IsAvailable AndAlso storeItem Is Nothing Then
             SilaStoreDesktop.TryAction(
                 Sub()
-                    storeItem = New VelratoStoreItemControl(SilaStoreDesktop.Repository())
+                    storeItem = New SilaStoreItemControl(SilaStoreDesktop.Repository())
                     XtraTabPageStoreOnline.Controls.Add(storeItem)
                     AddHandler storeItem.ImagesChanged, AddressOf ReloadItemImage
                     RefreshStoreItem()

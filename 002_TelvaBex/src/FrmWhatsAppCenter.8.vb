@@ -601,8 +601,8 @@ Partial Public Class FrmWhatsAppCenter
         Dim preferredAccountId As Long = _bulkSelectedAccountId
         Dim hasMoreRecipients As Boolean = True
         While hasMoreRecipients
-            Dim recipientResult As SilaWhatsAppRecipientEditResult
-            Using dialog As New FrmWhatsAppRecipientEditor(New SilaWhatsAppRecipientEditModel())
+            Dim recipientResult As VelratoWhatsAppRecipientEditResult
+            Using dialog As New FrmWhatsAppRecipientEditor(New VelratoWhatsAppRecipientEditModel())
                 ' Cancelling the editor ends the loop; recipients already added stay.
                 If dialog.ShowDialog(Me) <> DialogResult.OK Then Return
                 recipientResult = dialog.CommitResult
@@ -610,7 +610,7 @@ Partial Public Class FrmWhatsAppCenter
             If recipientResult.Action = VelratoWhatsAppDialogCommitAction.Cancel Then Exit While
 
             Try
-                Dim recipient As SilaWhatsAppRecipientEditModel = recipientResult.Model
+                Dim recipient As VelratoWhatsAppRecipientEditModel = recipientResult.Model
                 Dim result As VelratoWhatsAppImportResult =
                     SilaWhatsAppCenterPresenter.AddManualRecipient(AllBulkRows(), recipient.Name, recipient.Phone, Math.Max(0L, preferredAccountId))
                 AssignBulkImportResult(result)

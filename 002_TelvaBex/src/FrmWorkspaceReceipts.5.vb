@@ -26,7 +26,7 @@ Partial Public Class FrmWorkspaceReceipts
         BeginLoading()
         Try
             dashboardData.ClearError()
-            Dim result As VelratoWorkspaceMovementPage = Await VelratoWorkspaceAnalyticsExecutionGate.RunAsync(
+            Dim result As VelratoWorkspaceMovementPage = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(
                 Me.SchedulerModuleKey,
                 Function(token) Me._workspaceService.GetMovementPageAsync(context, token),
                 cancellationToken,

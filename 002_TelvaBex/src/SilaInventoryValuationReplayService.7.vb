@@ -117,7 +117,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
             Dim binding As DataTable
             Try
                 binding = ReadZeroCountBindingWithin(con, tx, lineID)
-            Catch ex As SilaCountJournalBindingException
+            Catch ex As VelratoCountJournalBindingException
                 ' A line whose binding cannot be read stays unplanned, so the caller's coverage
                 ' loop can still flag it for review.
                 Continue For

@@ -41,7 +41,7 @@ Partial Public NotInheritable Class SilaWebPrints
         Select Case family
             Case "financialtxn"
                 Call DemandPrint(user, "accounting.financialtxn.print")
-                Using report = SilaFinancialVoucherPrintService.LoadAuthorized(cs, sheet, document, True,
+                Using report = VelratoFinancialVoucherPrintService.LoadAuthorized(cs, sheet, document, True,
                     Sub(connection, transaction)
                         ' Compound classification is checked inside the loader's own connection
                         ' and transaction, alongside the data it loads.

@@ -208,7 +208,7 @@ Partial Public NotInheritable Class SilaWebPrints
         Dim costId = NativeReportId(args, "tree_cost_id"), projectId = NativeReportId(args, "project_id"), branchId = NativeReportId(args, "branch_id")
         Dim raw As DataTable, scope As String
         If key = "inventory_cost_reconciliation" Then
-            raw = SilaNativeInventoryCostReconciliation.Read(context, fromDate.Value, toDate.Value, NativeReportId(args, "item_id"), NativeReportId(args, "store_id"), costId, projectId, branchId, cancellation)
+            raw = VelratoNativeInventoryCostReconciliation.Read(context, fromDate.Value, toDate.Value, NativeReportId(args, "item_id"), NativeReportId(args, "store_id"), costId, projectId, branchId, cancellation)
             scope = CStr(raw.ExtendedProperties("ScopeLabel")) & " — " & CStr(entry("notes")(0))
         Else
             Using comparison = SilaNativeSalesAccountComparison.Read(context, fromDate.Value, toDate.Value, NativeReportId(args, "account_id"), costId, projectId, branchId, NativeReportId(args, "currency_id"), cancellation)

@@ -202,7 +202,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Throw New SilaWebRejection("WEB_BRANCH_NUMBER_TAKEN", "number")
         End If
 
-        Dim result As SilaBranchSaveResult
+        Dim result As VelratoBranchSaveResult
         Try
             ' ArgumentException and DBConcurrencyException from the service become client
             ' rejections. Any other exception propagates.

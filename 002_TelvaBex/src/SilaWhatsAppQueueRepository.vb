@@ -529,7 +529,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
         ' The real length is set before policy validation, so the policy sees the payload's size
         ' and not only the declared one.
         attachment.ActualSizeBytes = If(attachment.TemporaryBytes Is Nothing, 0L, CLng(attachment.TemporaryBytes.Length))
-        Dim validation = SilaWhatsAppAttachmentPolicy.ValidateMetadata(attachment)
+        Dim validation = VelratoWhatsAppAttachmentPolicy.ValidateMetadata(attachment)
         If Not String.IsNullOrWhiteSpace(validation) Then Throw New InvalidOperationException(validation)
         ' The name must be a bare file name. Any directory part makes Path.GetFileName differ from
         ' it.
@@ -969,7 +969,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
                     }
                     ' Metadata that fails policy is returned with its diagnostic and without
                     ' bytes.
-                    attachment.ValidationDiagnosticCode = SilaWhatsAppAttachmentPolicy.ValidateMetadata(attachment)
+                    attachment.ValidationDiagnosticCode = VelratoWhatsAppAttachmentPolicy.ValidateMetadata(attachment)
                     If Not String.IsNullOrWhiteSpace(attachment.ValidationDiagnosticCode) Then
                         Return attachment
                     End If
@@ -1230,7 +1230,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
         Dim count = ExecuteScalarInt(
             "SELECT COUNT(*) FROM dbo.TblWhatsAppOutbox WHERE BatchId=@Batch AND JobStatus=0",
             New SqlParameter("@Batch", SqlDbType.UniqueIdentifier) With {.Value = batchId})
-        If Not New SilaWhatsAppCampaignRepository(_connectionString, _authorizationPolicy).Pause(batchId) Then Return 0
+        If Not New VelratoWhatsAppCampaignRepository(_connectionString, _authorizationPolicy).Pause(batchId) Then Return 0
         Return count
     End Function
 
@@ -1240,7 +1240,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
         Dim count = ExecuteScalarInt(
             "SELECT COUNT(*) FROM dbo.TblWhatsAppOutbox WHERE BatchId=@Batch AND JobStatus=0",
             New SqlParameter("@Batch", SqlDbType.UniqueIdentifier) With {.Value = batchId})
-        If Not New SilaWhatsAppCampaignRepository(_connectionString, _authorizationPolicy).Resume(batchId) Then Return 0
+        If Not New VelratoWhatsAppCampaignRepository(_connectionString, _authorizationPolicy).Resume(batchId) Then Return 0
         Return count
     End Function
     ''' <summary>Cancels all queued/claimed jobs and lifetime-cancels any live batch.</summary>
@@ -1251,7 +1251,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
         Dim count = ExecuteScalarInt(
             "SELECT COUNT(*) FROM dbo.TblWhatsAppOutbox WHERE BatchId=@Batch AND JobStatus IN (0,1,2)",
             New SqlParameter("@Batch", SqlDbType.UniqueIdentifier) With {.Value = batchId})
-        If Not New SilaWhatsAppCampaignRepository(_connectionString, _authorizationPolicy).Cancel(batchId) Then Return 0
+        If Not New VelratoWhatsAppCampaignRepository(_connectionString, _authorizationPolicy).Cancel(batchId) Then Return 0
         Return count
     End Function
 

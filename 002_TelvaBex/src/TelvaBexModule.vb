@@ -1134,7 +1134,7 @@ Module TelvaBexModule
         ' Receipt-related costs are included only when the CostAsSarShra setting is nonzero.
         Dim includeReceiptCosts = Not ProgDr Is Nothing AndAlso OBJ.ToDec(ProgDr("CostAsSarShra")) <> 0
 
-        Dim result As VelratoItemCostCalculationResult = _
+        Dim result As SilaItemCostCalculationResult = _
             SilaItemCostService.Calculate(connectionString, itemId, includeReceiptCosts)
 
         ' A failed calculation throws instead of returning a number.

@@ -169,7 +169,7 @@ Partial Public Class UcSilaWorkspaceHome
         ' EndUpdate runs in Finally so a failed snapshot cannot leave the grid locked.
         gridAdministration.BeginUpdate()
         Try
-            gridAdministration.DataSource = SilaWorkspaceHomeUtilityPolicy.CreateSnapshot(authenticated, permitted, sourceSvg, sourceRaster)
+            gridAdministration.DataSource = VelratoWorkspaceHomeUtilityPolicy.CreateSnapshot(authenticated, permitted, sourceSvg, sourceRaster)
         Finally
             gridAdministration.EndUpdate()
         End Try
@@ -217,7 +217,7 @@ Partial Public Class UcSilaWorkspaceHome
 
     Private Sub tileViewAdministration_CustomUnboundColumnData(ByVal sender As Object, ByVal e As CustomColumnDataEventArgs) Handles tileViewAdministration.CustomUnboundColumnData
         If Not e.IsGetData OrElse e.Column IsNot colAdministrationTileImage Then Return
-        Dim utilities = TryCast(gridAdministration.DataSource, IList(Of SilaWorkspaceHomeUtilityDefinition))
+        Dim utilities = TryCast(gridAdministration.DataSource, IList(Of VelratoWorkspaceHomeUtilityDefinition))
         If utilities Is Nothing OrElse e.ListSourceRowIndex < 0 OrElse e.ListSourceRowIndex >= utilities.Count Then Return
         Dim utility = utilities(e.ListSourceRowIndex)
         ' The Settings utility always uses the "UtilitySettings" icon key instead of its own key.
@@ -228,7 +228,7 @@ Partial Public Class UcSilaWorkspaceHome
     Private Sub utilityToolTips_GetActiveObjectInfo(ByVal sender As Object, ByVal e As ToolTipControllerGetActiveObjectInfoEventArgs) Handles utilityToolTips.GetActiveObjectInfo
         If e.SelectedControl IsNot gridAdministration Then Return
         Dim hit = tileViewAdministration.CalcHitInfo(e.ControlMousePosition)
-        Dim utility = TryCast(tileViewAdministration.GetRow(hit.RowHandle), SilaWorkspaceHomeUtilityDefinition)
+        Dim utility = TryCast(tileViewAdministration.GetRow(hit.RowHandle), VelratoWorkspaceHomeUtilityDefinition)
         If utility IsNot Nothing Then e.Info = New ToolTipControlInfo(utility, utility.ToolTip)
     End Sub
 

@@ -141,7 +141,7 @@ Public NotInheritable Class VelratoAiEngine
                 stable.AppendLine("## ملخص ما سبق في هذه المحادثة")
                 stable.AppendLine(prompt.Summary.Trim())
             End If
-            VelratoAgentSystemPromptBuilder.AppendWebPreferences(stable, prompt)
+            SilaAgentSystemPromptBuilder.AppendWebPreferences(stable, prompt)
             Dim companyMemory = VelratoAiCompanyMemory.PromptSection(session)
             If companyMemory <> "" Then
                 stable.AppendLine()
@@ -156,12 +156,12 @@ Public NotInheritable Class VelratoAiEngine
             End If
         End If
 
-        Dim pendingQuestion = VelratoAiDocumentTools.PendingSection(context.ChatId, session.UserNo)
+        Dim pendingQuestion = SilaAiDocumentTools.PendingSection(context.ChatId, session.UserNo)
         If pendingQuestion <> "" Then
             stable.AppendLine()
             stable.AppendLine(pendingQuestion)
         End If
-        Dim pendingAnswer = VelratoAiDocumentSender.PendingSection(context.ChatId, session.UserNo)
+        Dim pendingAnswer = SilaAiDocumentSender.PendingSection(context.ChatId, session.UserNo)
         If pendingAnswer <> "" Then stable.AppendLine(pendingAnswer)
         Dim pendingDraft = VelratoAgentCompanyContext.PendingDescription(context.ChatId)
         If pendingDraft <> "" Then
@@ -202,7 +202,7 @@ Public NotInheritable Class VelratoAiEngine
             staff.AppendLine(Knowledge("VELRATO_AI_DATABASE.md"))
             staff.AppendLine()
             staff.AppendLine("# دلالات إضافية من كتالوج سيلا")
-            staff.AppendLine(VelratoAgentKnowledge.SemanticsDigest())
+            staff.AppendLine(SilaAgentKnowledge.SemanticsDigest())
             _staticPrompt = staff.ToString().Trim()
             Return _staticPrompt
         End SyncLock
@@ -772,12 +772,12 @@ Public NotInheritable Class VelratoAiEngine
                 Return SilaProcessResult.CreateFailure("يجب تسجيل الدخول أولاً.", "")
             End If
 
-            If VelratoAiDocumentTools.IsDocumentAction(action) Then
+            If SilaAiDocumentTools.IsDocumentAction(action) Then
                 Dim documentLedger = If(SilaAgentCommitments.Current, New SilaAgentCommitments())
                 documentLedger.Progress("يحفظ المستندات…")
                 Dim documentWatch = Stopwatch.StartNew()
                 Dim documentLabel = If(String.IsNullOrWhiteSpace(label), action, label.Trim())
-                Dim documentResult = VelratoAiDocumentTools.HandleAction(chatId, session, action)
+                Dim documentResult = SilaAiDocumentTools.HandleAction(chatId, session, action)
                 Dim documentFact = documentLedger.RecordAction(action, documentLabel, documentResult)
                 Dim documentMemory = SilaAiMemory.Load(chatId, session)
                 Dim documentCall = New SilaAiToolCall With {
@@ -799,14 +799,14 @@ Public NotInheritable Class VelratoAiEngine
             Dim sw = Stopwatch.StartNew()
 
             Dim result As SilaProcessResult
-            If VelratoAiDocumentSender.IsSendAction(action) Then
-                result = VelratoAiDocumentSender.HandleAction(chatId, session, action, logContext)
-            ElseIf VelratoAiCollection.IsAction(action) Then
-                result = VelratoAiCollection.HandleAction(chatId, session, action)
+            If SilaAiDocumentSender.IsSendAction(action) Then
+                result = SilaAiDocumentSender.HandleAction(chatId, session, action, logContext)
+            ElseIf SilaAiCollection.IsAction(action) Then
+                result = SilaAiCollection.HandleAction(chatId, session, action)
             ElseIf VelratoAiWorkOrders.IsAction(action) Then
                 result = VelratoAiWorkOrders.HandleAction(chatId, session, action)
             Else
-                Dim captured = Await VelratoAgentDataCapture.RunAsync(Of SilaProcessResult)(
+                Dim captured = Await SilaAgentDataCapture.RunAsync(Of SilaProcessResult)(
                     Function() VelratoAgentRuntime.RunLegacyAsync(Of SilaProcessResult)(
                         Function() SilaAiOrchestrator.ProcessCallbackSelection(chatId, action, resourceUse))).ConfigureAwait(False)
                 ' A legacy handler that returns nothing becomes a generic failure, so RecordAction

@@ -613,7 +613,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         ' Any outcome other than Recorded throws. The header and lines already inserted are then
         ' undone only by the caller's transaction.
         Dim linkResult As SilaDocumentLinkResult = SilaDocumentLinkService.RecordLinks(connection, transaction, links, actor, canExecute)
-        If linkResult.Outcome <> VelratoDocumentLinkOutcome.Recorded Then Throw New InvalidOperationException(
+        If linkResult.Outcome <> SilaDocumentLinkOutcome.Recorded Then Throw New InvalidOperationException(
             If(linkResult.Message = String.Empty, "تعذر ربط المستند بالأمر.", linkResult.Message))
 
         WriteHistory(connection, transaction, request.TargetSheetID, targetFatoraId, actor, "إنشاء من أمر",
@@ -722,9 +722,9 @@ Public NotInheritable Class VelratoOrderDocumentFactory
                                              Optional ByVal canExecute As Func(Of String, Boolean) = Nothing) As SilaDocumentLinkResult
         SilaOrderWorkflowSql.RequireTransaction(connection, transaction)
 
-        Dim result As New SilaDocumentLinkResult() With {.Outcome = VelratoDocumentLinkOutcome.NothingToRecord}
+        Dim result As New SilaDocumentLinkResult() With {.Outcome = SilaDocumentLinkOutcome.NothingToRecord}
         If Not VelratoOrderWorkflowSettings.IsActiveFor(connection, transaction, targetDocType) Then
-            result.Outcome = VelratoDocumentLinkOutcome.WorkflowOff
+            result.Outcome = SilaDocumentLinkOutcome.WorkflowOff
             Return result
         End If
 
@@ -779,7 +779,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
             ' Any item that no source order contains refuses the whole resync before any link is
             ' touched.
             If result.Problems.Count > 0 Then
-                result.Outcome = VelratoDocumentLinkOutcome.Refused
+                result.Outcome = SilaDocumentLinkOutcome.Refused
                 Return result
             End If
             added = wanted.Count > countBefore
@@ -793,7 +793,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
             For Each sourceGroup In existing.Select(Function(item) New SilaDocumentKey(item.SourceDocType, item.SourceFatoraID)).Distinct()
                 SilaOrderStateService.Recalculate(connection, transaction, sourceGroup.DocType, sourceGroup.FatoraID)
             Next
-            result.Outcome = VelratoDocumentLinkOutcome.Recorded
+            result.Outcome = SilaDocumentLinkOutcome.Recorded
             Return result
         End If
 
@@ -803,7 +803,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
             ' الإذن لا يبقى بلا أصناف مرتبطة.
             Dim targetBook As Integer = VelratoOrderWorkflowSettings.ReadBook(connection, transaction, targetDocType).BookType
             If targetBook = 15 OrElse targetBook = 16 Then
-                result.Outcome = VelratoDocumentLinkOutcome.Refused
+                result.Outcome = SilaDocumentLinkOutcome.Refused
                 result.Problems.Add("الإذن بلا أصناف؛ نزّل أصناف الأمر أو احذف الإذن.")
                 Return result
             End If
@@ -814,12 +814,12 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         transaction.Save("OrderWfResync")
         SilaDocumentLinkService.RemoveLinksOfTarget(connection, transaction, targetDocType, targetFatoraId, actor)
         If wanted.Count = 0 Then
-            result.Outcome = VelratoDocumentLinkOutcome.Removed
+            result.Outcome = SilaDocumentLinkOutcome.Removed
             Return result
         End If
         Dim linkResult As SilaDocumentLinkResult = SilaDocumentLinkService.RecordLinks(connection, transaction, wanted, actor, canExecute)
         ' Failure returns RecordLinks' own result, after restoring the old links.
-        If linkResult.Outcome <> VelratoDocumentLinkOutcome.Recorded Then transaction.Rollback("OrderWfResync")
+        If linkResult.Outcome <> SilaDocumentLinkOutcome.Recorded Then transaction.Rollback("OrderWfResync")
         Return linkResult
     End Function
 

@@ -350,7 +350,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Dim askOrder As Boolean = NumberOf(ProgRow(c, tx, user),
                     "EnterFatoraGarmetra") = 1 AndAlso
                 family <> 17 AndAlso family <> 18 AndAlso
-                VelratoLegacyOrderLink.RuleApplies(c, tx)
+                SilaLegacyOrderLink.RuleApplies(c, tx)
             Dim canSkip As Boolean = user.Can(
                 "workorders.skipinvoices.access")
             order = New JObject(

@@ -5,7 +5,7 @@ Partial Public Class FrmMain
 
     Private Shared Function ReminderRound(cs As String, userNo As Long, computer As String) As ReminderRoundResult
         Dim round As New ReminderRoundResult
-        Dim settings As SilaReminderSettingsSnapshot = SilaReminderService.LoadSettings(cs)
+        Dim settings As VelratoReminderSettingsSnapshot = SilaReminderService.LoadSettings(cs)
         ' Without the schema, an empty round is returned with Sound at its default, so nothing is
         ' shown and no sound plays.
         If Not settings.SchemaReady Then Return round
@@ -351,7 +351,7 @@ Partial Public Class FrmMain
     Private Sub BindWorkspaceHomeUtilities()
         ' The home utilities count as authenticated only after the session is initialized and
         ' while no presentation is being prepared.
-        Dim authenticated As Boolean = SilaWorkspaceHomeUtilityPolicy.IsAuthenticated(
+        Dim authenticated As Boolean = VelratoWorkspaceHomeUtilityPolicy.IsAuthenticated(
             AuthenticatedSessionInitialized AndAlso Not _preparingAuthenticatedPresentation,
             VelratoWorkspaceAuthorizationService.CurrentUserNumber())
         workspaceHome.BindHomeUtilities(authenticated,
@@ -362,7 +362,7 @@ Partial Public Class FrmMain
 
     Private Sub workspaceHome_UtilityRequested(kind As VelratoWorkspaceHomeUtilityKind) Handles workspaceHome.UtilityRequested
         If Not UseSilaWorkspace OrElse Not AuthenticatedSessionInitialized OrElse _preparingAuthenticatedPresentation Then Return
-        If Not SilaWorkspaceHomeUtilityPolicy.IsAllowed(kind, True, AddressOf WorkspaceHomeUtilityPermitted) Then
+        If Not VelratoWorkspaceHomeUtilityPolicy.IsAllowed(kind, True, AddressOf WorkspaceHomeUtilityPermitted) Then
             ' A utility that is no longer allowed is not run. The buttons are rebound so the home
             ' screen shows current permissions.
             BindWorkspaceHomeUtilities()
@@ -374,7 +374,7 @@ Partial Public Class FrmMain
         End If
         Dim item As DevExpress.XtraBars.BarItem = WorkspaceHomeUtilitySource(kind)
         If item Is Nothing Then Return
-        If SilaWorkspaceHomeUtilityPolicy.IsPublicUtility(kind) Then
+        If VelratoWorkspaceHomeUtilityPolicy.IsPublicUtility(kind) Then
             Select Case kind
                 ' Public utilities call the ribbon click handlers directly with Nothing as the
                 ' event args.
