@@ -154,7 +154,7 @@ Public NotInheritable Class VelratoAgentCompanyContext
 
         Dim sb As New System.Text.StringBuilder()
         ' The earlier request is truncated to 160 chars to keep the prompt line short.
-        sb.Append("- عملية معلّقة من طلب سابق «" & DorteNex.Truncate(If(pend.UserText, ""), 160) & "» تنتظر: " & label & ".")
+        sb.Append("- عملية معلّقة من طلب سابق «" & SilaAgentText.Truncate(If(pend.UserText, ""), 160) & "» تنتظر: " & label & ".")
         If pend.Options IsNot Nothing AndAlso pend.Options.Count > 0 Then
             ' Shows at most 6 non-null options. A null label shows as empty.
             sb.Append(" الخيارات المعروضة: " & String.Join("، ", pend.Options.Where(Function(o) o IsNot Nothing).Take(6).Select(Function(o) If(o.Label, "")).ToArray()) & ".")

@@ -25,9 +25,9 @@ Public NotInheritable Class VelratoAgentDimensionTools
         out.Add(New SilaAgentTool() With {
             .Name = "subledger_summary",
             .Description = "ملخص الحسابات التحليلية لكل حساب إجمالي (العملاء، الموردون، الموظفون...): عدد الحسابات التحليلية، رصيد الإجمالي، مجموعها، والفرق. مع checks=true يعرض أسباب عدم المطابقة (قيود مباشرة على الحساب الإجمالي، تكرار بالاسم أو الهاتف...).",
-            .Schema = DorteNex.ObjectSchema(New Newtonsoft.Json.Linq.JProperty() {
-                DorteNex.Prop("as_of", "string", "حتى تاريخ yyyy-MM-dd (افتراضي اليوم).", Nothing),
-                DorteNex.Prop("checks", "boolean", "عرض تفاصيل فحوص المطابقة.", Nothing)}),
+            .Schema = SilaAgentText.ObjectSchema(New Newtonsoft.Json.Linq.JProperty() {
+                SilaAgentText.Prop("as_of", "string", "حتى تاريخ yyyy-MM-dd (افتراضي اليوم).", Nothing),
+                SilaAgentText.Prop("checks", "boolean", "عرض تفاصيل فحوص المطابقة.", Nothing)}),
             .AnyPermission = New String() {"BarSubLedger"},
             .IsAvailable = AvailSubLedger,
             .Handler = Function(ctx, args) Task.FromResult(ExecuteCaptured(ctx, Function() SubLedgerSummary(ctx, args), "BarSubLedger"))})
@@ -35,12 +35,12 @@ Public NotInheritable Class VelratoAgentDimensionTools
         out.Add(New SilaAgentTool() With {
             .Name = "debt_aging",
             .Description = "أعمار الديون للحسابات التحليلية (أقدم الفواتير أولًا): غير مستحق، حتى 30، 60، 90، 180، أكثر من 180 يومًا، مع الدفعات المقدمة وتجاوز سقف الائتمان. control = اسم الحساب الإجمالي أو نوعه (مثل العملاء أو الموردين) أو فارغ للكل. basis: document تاريخ المستند، due تاريخ الاستحقاق.",
-            .Schema = DorteNex.ObjectSchema(New Newtonsoft.Json.Linq.JProperty() {
-                DorteNex.Prop("control", "string", "جزء من اسم الحساب الإجمالي أو نوعه (اختياري).", Nothing),
-                DorteNex.Prop("as_of", "string", "حتى تاريخ yyyy-MM-dd.", Nothing),
-                DorteNex.Prop("basis", "string", "أساس العمر.", New String() {"document", "due"}),
-                DorteNex.Prop("top", "integer", "أكبر N حساب بالرصيد (افتراضي 15).", Nothing),
-                DorteNex.Prop("output", "string", "text أو pdf.", New String() {"text", "pdf"})}),
+            .Schema = SilaAgentText.ObjectSchema(New Newtonsoft.Json.Linq.JProperty() {
+                SilaAgentText.Prop("control", "string", "جزء من اسم الحساب الإجمالي أو نوعه (اختياري).", Nothing),
+                SilaAgentText.Prop("as_of", "string", "حتى تاريخ yyyy-MM-dd.", Nothing),
+                SilaAgentText.Prop("basis", "string", "أساس العمر.", New String() {"document", "due"}),
+                SilaAgentText.Prop("top", "integer", "أكبر N حساب بالرصيد (افتراضي 15).", Nothing),
+                SilaAgentText.Prop("output", "string", "text أو pdf.", New String() {"text", "pdf"})}),
             .AnyPermission = New String() {"BarSubLedger"},
             .IsAvailable = AvailSubLedger,
             .Handler = Function(ctx, args) Task.FromResult(ExecuteCaptured(ctx, Function() DebtAging(ctx, args), "BarSubLedger"))})
@@ -48,11 +48,11 @@ Public NotInheritable Class VelratoAgentDimensionTools
         out.Add(New SilaAgentTool() With {
             .Name = "party_card",
             .Description = "بطاقة الحساب التحليلي الموحدة لعميل/مورد: الحسابات المرتبطة، جهات الاتصال، سقف الائتمان، وكشف موحد للفترة.",
-            .Schema = DorteNex.ObjectSchema(New Newtonsoft.Json.Linq.JProperty() {
-                DorteNex.Prop("account", "string", "اسم أو رقم حساب العميل أو المورد.", Nothing),
-                DorteNex.Prop("period", "string", "فترة الكشف.", New String() {"all", "this_month", "last_month", "this_year", "last_year"}),
-                DorteNex.Prop("from", "string", "yyyy-MM-dd", Nothing),
-                DorteNex.Prop("to", "string", "yyyy-MM-dd", Nothing)}, "account"),
+            .Schema = SilaAgentText.ObjectSchema(New Newtonsoft.Json.Linq.JProperty() {
+                SilaAgentText.Prop("account", "string", "اسم أو رقم حساب العميل أو المورد.", Nothing),
+                SilaAgentText.Prop("period", "string", "فترة الكشف.", New String() {"all", "this_month", "last_month", "this_year", "last_year"}),
+                SilaAgentText.Prop("from", "string", "yyyy-MM-dd", Nothing),
+                SilaAgentText.Prop("to", "string", "yyyy-MM-dd", Nothing)}, "account"),
             .AnyPermission = New String() {"BarParty", "BarSubLedgerParties"},
             .IsAvailable = Function(ctx) SilaAgentCoreTools.SafeBool(Function() SilaPartyService.SchemaReady(ctx.ConnectionString)),
             .Handler = Function(ctx, args) Task.FromResult(ExecuteCaptured(ctx, Function() PartyCard(ctx, args), "BarParty", "BarSubLedgerParties"))})
@@ -60,33 +60,33 @@ Public NotInheritable Class VelratoAgentDimensionTools
         out.Add(New SilaAgentTool() With {
             .Name = "list_projects",
             .Description = "قائمة المشاريع مع النوع والحالة والعميل وقيمة العقد والتكلفة التقديرية والفرع.",
-            .Schema = DorteNex.ObjectSchema(New Newtonsoft.Json.Linq.JProperty() {
-                DorteNex.Prop("search", "string", "جزء من اسم المشروع (اختياري).", Nothing)}),
+            .Schema = SilaAgentText.ObjectSchema(New Newtonsoft.Json.Linq.JProperty() {
+                SilaAgentText.Prop("search", "string", "جزء من اسم المشروع (اختياري).", Nothing)}),
             .AnyPermission = New String() {"BarProject", "BarProjectHaraka"},
             .IsAvailable = AvailProjects,
             .Handler = Function(ctx, args) Task.FromResult(ExecuteCaptured(ctx, Function() ListProjects(ctx, args), "BarProject", "BarProjectHaraka"))})
 
         Dim statementProps As New List(Of Newtonsoft.Json.Linq.JProperty) From {
-            DorteNex.Prop("project", "string", "اسم المشروع أو رقمه.", Nothing),
-            DorteNex.Prop("documents", "boolean", "أرفق قائمة مستندات المشروع PDF.", Nothing)}
+            SilaAgentText.Prop("project", "string", "اسم المشروع أو رقمه.", Nothing),
+            SilaAgentText.Prop("documents", "boolean", "أرفق قائمة مستندات المشروع PDF.", Nothing)}
         ' The shared period arguments are appended after the tool's own properties.
-        statementProps.AddRange(DorteNex.PeriodProps())
+        statementProps.AddRange(SilaAgentText.PeriodProps())
         out.Add(New SilaAgentTool() With {
             .Name = "project_statement",
             .Description = "كشف المشروع: الإيرادات، المردودات، التكلفة، المواد، المصروفات، المقبوضات والمدفوعات، الربح وهامشه، ونسبة الإنجاز الزمنية. الفترة الافتراضية كل عمر المشروع.",
-            .Schema = DorteNex.ObjectSchema(statementProps, "project"),
+            .Schema = SilaAgentText.ObjectSchema(statementProps, "project"),
             .AnyPermission = New String() {"BarProjectHaraka", "BarProject"},
             .IsAvailable = AvailProjects,
             .Handler = Function(ctx, args) Task.FromResult(ExecuteCaptured(ctx, Function() ProjectStatement(ctx, args), "BarProjectHaraka", "BarProject"))})
 
         Dim branchProps As New List(Of Newtonsoft.Json.Linq.JProperty) From {
-            DorteNex.Prop("report", "string", "compare مقارنة الفروع (مبيعات، مشتريات، مقبوضات، مصروفات، ربح)، reconcile مطابقة جاري الفروع.", New String() {"compare", "reconcile"}),
-            DorteNex.Prop("exclude_interbranch", "boolean", "استبعاد الحركات بين الفروع من المقارنة.", Nothing)}
-        branchProps.AddRange(DorteNex.PeriodProps())
+            SilaAgentText.Prop("report", "string", "compare مقارنة الفروع (مبيعات، مشتريات، مقبوضات، مصروفات، ربح)، reconcile مطابقة جاري الفروع.", New String() {"compare", "reconcile"}),
+            SilaAgentText.Prop("exclude_interbranch", "boolean", "استبعاد الحركات بين الفروع من المقارنة.", Nothing)}
+        branchProps.AddRange(SilaAgentText.PeriodProps())
         out.Add(New SilaAgentTool() With {
             .Name = "branch_reports",
             .Description = "تقارير الفروع: مقارنة أداء الفروع، ومطابقة الحسابات الجارية بين الفروع. تُعرض فقط الفروع المسموحة للمستخدم.",
-            .Schema = DorteNex.ObjectSchema(branchProps, "report"),
+            .Schema = SilaAgentText.ObjectSchema(branchProps, "report"),
             .AnyPermission = New String() {"BarBranchReports"},
             .IsAvailable = AvailBranches,
             .Handler = Function(ctx, args) Task.FromResult(ExecuteCaptured(ctx, Function() BranchReports(ctx, args), "BarBranchReports"))})
@@ -315,16 +315,16 @@ Public NotInheritable Class VelratoAgentDimensionTools
     Private Shared Function SubLedgerSummary(ctx As SilaAgentToolContext, args As Newtonsoft.Json.Linq.JObject) As SilaAgentToolResult
         Dim cs = ctx.ConnectionString
         DemandWholeLedgerScope(ctx)
-        Dim asOf = ParseDate(DorteNex.Str(args, "as_of"), DateTime.Today)
+        Dim asOf = ParseDate(SilaAgentText.Str(args, "as_of"), DateTime.Today)
         Dim controls = SilaSubLedgerControlService.LoadControls(cs)
         If controls.Count = 0 Then Return SilaAgentToolResult.Text("لا توجد حسابات إجمالية معرفة للحساب التحليلي.", 0)
         Dim table = SilaSubLedgerReportService.LoadSummary(cs, controls, SilaSubLedgerControlService.ChartMode(), asOf)
         Dim sb As New System.Text.StringBuilder("ملخص الحسابات التحليلية حتى " & asOf.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & vbLf)
-        sb.AppendLine(DorteNex.TableForModel(table, 30, 3000))
-        If DorteNex.Bool(args, "checks", False) Then
+        sb.AppendLine(SilaAgentText.TableForModel(table, 30, 3000))
+        If SilaAgentText.Bool(args, "checks", False) Then
             Dim checks = SilaSubLedgerReportService.LoadChecks(cs, controls, SilaSubLedgerControlService.ChartMode(), asOf)
             sb.AppendLine("فحوص المطابقة:")
-            sb.AppendLine(DorteNex.TableForModel(checks, 30, 3000))
+            sb.AppendLine(SilaAgentText.TableForModel(checks, 30, 3000))
         End If
         Return SilaAgentToolResult.Text(sb.ToString(), table.Rows.Count)
     End Function
@@ -332,11 +332,11 @@ Public NotInheritable Class VelratoAgentDimensionTools
     Private Shared Function DebtAging(ctx As SilaAgentToolContext, args As Newtonsoft.Json.Linq.JObject) As SilaAgentToolResult
         Dim cs = ctx.ConnectionString
         DemandWholeLedgerScope(ctx, True)
-        Dim asOf = ParseDate(DorteNex.Str(args, "as_of"), DateTime.Today)
+        Dim asOf = ParseDate(SilaAgentText.Str(args, "as_of"), DateTime.Today)
         ' Any basis other than "due", including an empty one, ages by document date.
-        Dim byDue = (DorteNex.Str(args, "basis").ToLowerInvariant() = "due")
+        Dim byDue = (SilaAgentText.Str(args, "basis").ToLowerInvariant() = "due")
         Dim controls = SilaSubLedgerControlService.LoadControls(cs)
-        Dim ctrlFilter = VelratoCanonicalTerms.NormalizeArabic(DorteNex.Str(args, "control")).ToLowerInvariant()
+        Dim ctrlFilter = VelratoCanonicalTerms.NormalizeArabic(SilaAgentText.Str(args, "control")).ToLowerInvariant()
         If ctrlFilter <> "" Then
             ' The control text matches either the control account's tree name or its party type
             ' caption, as a substring after normalization.
@@ -365,7 +365,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
         totalSb.AppendLine()
         totalSb.AppendLine("دفعات مقدمة: " & SilaAgentAccountingTools.Fmt(SumColumn(table, "Advance")) & " | تجاوز السقف: " & SilaAgentAccountingTools.Fmt(SumColumn(table, "OverLimit")))
         ' top is clamped to 1..50, so 100 becomes 50 and 0 becomes 1.
-        Dim topN = CInt(Math.Max(1, Math.Min(50, DorteNex.Int(args, "top", 15))))
+        Dim topN = CInt(Math.Max(1, Math.Min(50, SilaAgentText.Int(args, "top", 15))))
         Dim topTable = table.Clone()
         ' Rows are ranked by absolute balance, so large credit balances rank alongside large
         ' debts.
@@ -379,15 +379,15 @@ Public NotInheritable Class VelratoAgentDimensionTools
         Next
         Dim result As New SilaAgentToolResult() With {.RowCount = table.Rows.Count}
         ' A PDF is produced only when asked for and when there is at least one row.
-        If DorteNex.Str(args, "output").ToLowerInvariant() = "pdf" AndAlso table.Rows.Count > 0 Then
+        If SilaAgentText.Str(args, "output").ToLowerInvariant() = "pdf" AndAlso table.Rows.Count > 0 Then
             ' The PDF subtitle is the first line of the totals text, which holds the date and the
             ' ageing basis.
-            Dim pdf = DorteNex.TableToPdf("أعمار الديون", totalSb.ToString().Split(CChar(vbLf))(0), table, New Dictionary(Of String, String) From {
+            Dim pdf = SilaAgentText.TableToPdf("أعمار الديون", totalSb.ToString().Split(CChar(vbLf))(0), table, New Dictionary(Of String, String) From {
                 {"ControlName", "الحساب الإجمالي"}, {"TreeNum", "الرقم"}, {"TreeName", "الحساب التحليلي"}, {"MobileNo", "الهاتف"}, {"Balance", "الرصيد"},
                 {"NotDue", "غير مستحق"}, {"D30", "30"}, {"D60", "60"}, {"D90", "90"}, {"D180", "180"}, {"Over180", "+180"}, {"Advance", "مقدم"}, {"OverLimit", "تجاوز السقف"}}, 5000, ctx.LogContext)
-            result.UserFacing = DorteNex.PdfResult(pdf, "أعمار الديون", table.Rows.Count)
+            result.UserFacing = SilaAgentText.PdfResult(pdf, "أعمار الديون", table.Rows.Count)
         End If
-        result.TextForModel = totalSb.ToString() & "الإجماليات تشمل كامل النطاق؛ الجدول التالي يعرض أكبر " & topTable.Rows.Count.ToString(Globalization.CultureInfo.InvariantCulture) & " حسابًا فقط:" & vbLf & DorteNex.TableForModel(topTable, topN, 3500)
+        result.TextForModel = totalSb.ToString() & "الإجماليات تشمل كامل النطاق؛ الجدول التالي يعرض أكبر " & topTable.Rows.Count.ToString(Globalization.CultureInfo.InvariantCulture) & " حسابًا فقط:" & vbLf & SilaAgentText.TableForModel(topTable, topN, 3500)
         Return result
     End Function
 
@@ -409,7 +409,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
         Dim cs = ctx.ConnectionString
         DemandWholeLedgerScope(ctx)
         ' On web turns the account text goes through AccountTextForLegacy before it is resolved.
-        Dim resolved = SilaTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = If(SilaAssistantGateway.IsWebTurn, SilaAgentCoreTools.AccountTextForLegacy(DorteNex.Str(args, "account"), ctx), DorteNex.Str(args, "account"))}, "account", ctx.LogContext)
+        Dim resolved = SilaTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = If(SilaAssistantGateway.IsWebTurn, SilaAgentCoreTools.AccountTextForLegacy(SilaAgentText.Str(args, "account"), ctx), SilaAgentText.Str(args, "account"))}, "account", ctx.LogContext)
         If resolved Is Nothing OrElse Not resolved.IsResolved Then Return SilaAgentToolResult.Fail("الحساب غير محدد بدقة. استعمل find_account أولًا.")
         Dim TreeID = resolved.ResolvedEntity.Id.Value
         Dim partyID = SilaPartyService.FindByTreeID(cs, TreeID)
@@ -422,7 +422,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
             Dim parties = SilaPartyService.ReadParties(cs)
             For Each r As DataRow In parties.Rows
                 If parties.Columns.Contains("PartyID") AndAlso Convert.ToInt64(r("PartyID"), System.Globalization.CultureInfo.InvariantCulture) = partyID Then
-                    sb.AppendLine("بطاقة الحساب التحليلي: " & DorteNex.TableForModel(SingleRow(parties, r), 1, 800))
+                    sb.AppendLine("بطاقة الحساب التحليلي: " & SilaAgentText.TableForModel(SingleRow(parties, r), 1, 800))
                     For Each nv In {"CustomerTreeID", "SupplierTreeID"}
                         If parties.Columns.Contains(nv) AndAlso r(nv) IsNot DBNull.Value Then
                             Dim bt = Convert.ToInt64(r(nv), System.Globalization.CultureInfo.InvariantCulture)
@@ -432,7 +432,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
                 End If
             Next
             Dim contacts = SilaPartyService.LoadContacts(cs, partyID)
-            If contacts.Rows.Count > 0 Then sb.AppendLine("جهات الاتصال:" & vbLf & DorteNex.TableForModel(contacts, 10, 800))
+            If contacts.Rows.Count > 0 Then sb.AppendLine("جهات الاتصال:" & vbLf & SilaAgentText.TableForModel(contacts, 10, 800))
         Else
             sb.AppendLine("(لا توجد بطاقة موحدة مرتبطة؛ الكشف للحساب نفسه.)")
         End If
@@ -440,11 +440,11 @@ Public NotInheritable Class VelratoAgentDimensionTools
         If Not String.IsNullOrWhiteSpace(credit) Then sb.AppendLine("الائتمان: " & credit)
         Dim f As DateTime, t As DateTime
         ' With no period given, the statement covers this year.
-        DorteNex.PeriodDates(DorteNex.ResolvePeriod(args, "this_year"), f, t, True)
+        SilaAgentText.PeriodDates(SilaAgentText.ResolvePeriod(args, "this_year"), f, t, True)
         ' One statement is built across all collected accounts, not one per account.
         Dim statement = SilaPartyService.LoadStatement(cs, trees, f, t)
         sb.AppendLine("الكشف الموحد من " & f.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & " إلى " & t.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & ":")
-        sb.AppendLine(DorteNex.TableForModel(statement, 25, 3000))
+        sb.AppendLine(SilaAgentText.TableForModel(statement, 25, 3000))
         Return SilaAgentToolResult.Text(sb.ToString(), statement.Rows.Count)
     End Function
 
@@ -459,7 +459,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
         ' applies.
         Dim allowed = If(BranchesEnabled(ctx.ConnectionString), AllowedBranches(ctx), Nothing)
         Dim table = SilaProjectService.ReadProjects(cs, False, False, 0)
-        Dim needle = VelratoCanonicalTerms.NormalizeArabic(DorteNex.Str(args, "search")).ToLowerInvariant()
+        Dim needle = VelratoCanonicalTerms.NormalizeArabic(SilaAgentText.Str(args, "search")).ToLowerInvariant()
         Dim out As New DataTable()
         For Each columnName In {"ProjectNo", "ProjectName", "ProjectTypeName", "ProjectStateName", "CustomerName", "ContractValue", "EstimatedCost", "DateStart", "DateFinish", "BranchName"}
             ' Columns absent from the source are added as String and filled with DBNull.
@@ -493,12 +493,12 @@ Public NotInheritable Class VelratoAgentDimensionTools
                 out.Rows.Add(values.ToArray())
             End If
         Next
-        Return SilaAgentToolResult.Text("المشاريع:" & vbLf & DorteNex.TableForModel(out, 40, 4000), out.Rows.Count)
+        Return SilaAgentToolResult.Text("المشاريع:" & vbLf & SilaAgentText.TableForModel(out, 40, 4000), out.Rows.Count)
     End Function
 
     Private Shared Function ProjectStatement(ctx As SilaAgentToolContext, args As Newtonsoft.Json.Linq.JObject) As SilaAgentToolResult
         Dim cs = ctx.ConnectionString
-        Dim projectID = ResolveProjectId(cs, DorteNex.Str(args, "project"))
+        Dim projectID = ResolveProjectId(cs, SilaAgentText.Str(args, "project"))
         If projectID <= 0 Then Return SilaAgentToolResult.Fail("لم أحدد المشروع بدقة. استعمل list_projects.")
         If BranchesEnabled(cs) Then
             Dim allowed = AllowedBranches(ctx)
@@ -516,13 +516,13 @@ Public NotInheritable Class VelratoAgentDimensionTools
         Dim f As DateTime? = Nothing, t As DateTime? = Nothing
         ' With no period argument at all, f and t stay Nothing and the statement covers the whole
         ' project life.
-        If DorteNex.Str(args, "period") <> "" OrElse DorteNex.Str(args, "from") <> "" OrElse
-           DorteNex.Str(args, "to") <> "" OrElse DorteNex.Str(args, "period_text") <> "" Then
-            Dim df = DorteNex.ResolvePeriod(args, "this_year")
+        If SilaAgentText.Str(args, "period") <> "" OrElse SilaAgentText.Str(args, "from") <> "" OrElse
+           SilaAgentText.Str(args, "to") <> "" OrElse SilaAgentText.Str(args, "period_text") <> "" Then
+            Dim df = SilaAgentText.ResolvePeriod(args, "this_year")
             ' If the resolved period has no start, the whole-life range is kept.
             If Not String.IsNullOrWhiteSpace(df.From) Then
                 Dim dFrom As DateTime, dTo As DateTime
-                DorteNex.PeriodDates(df, dFrom, dTo, True)
+                SilaAgentText.PeriodDates(df, dFrom, dTo, True)
                 f = dFrom : t = dTo
             End If
         End If
@@ -545,7 +545,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
         If progress.HasValue Then sb.AppendLine("الإنجاز الزمني: " & progress.Value.ToString(Globalization.CultureInfo.InvariantCulture) & "%")
         ' RowCount is the statement's document count, not a table row count.
         Dim result As New SilaAgentToolResult() With {.RowCount = stmt.DocumentCount}
-        If DorteNex.Bool(args, "documents", False) Then
+        If SilaAgentText.Bool(args, "documents", False) Then
             Dim docs = VelratoProjectStatementService.ReadMovement(cs, projectID, f, t, 0, 0, 5000, "", 0)
             If Not canRead Then
                 ' Any column whose name contains Cost or Profit, in any case, is removed for users
@@ -554,8 +554,8 @@ Public NotInheritable Class VelratoAgentDimensionTools
                     docs.Columns.Remove(col)
                 Next
             End If
-            Dim pdf = DorteNex.TableToPdf("مستندات المشروع " & stmt.ProjectName, "", docs, Nothing, 5000, ctx.LogContext)
-            result.UserFacing = DorteNex.PdfResult(pdf, "مستندات المشروع", docs.Rows.Count)
+            Dim pdf = SilaAgentText.TableToPdf("مستندات المشروع " & stmt.ProjectName, "", docs, Nothing, 5000, ctx.LogContext)
+            result.UserFacing = SilaAgentText.PdfResult(pdf, "مستندات المشروع", docs.Rows.Count)
             ' ReadMovement is capped at 5000 rows. A full result may be truncated, so the text
             ' says so.
             If docs.Rows.Count >= 5000 Then sb.AppendLine("قائمة المستندات بلغت حد العرض 5000 سطر؛ لا تمثل هذه القائمة بالضرورة جميع مستندات المشروع.")
@@ -569,15 +569,15 @@ Public NotInheritable Class VelratoAgentDimensionTools
         Dim allowed = AllowedBranches(ctx)
         Dim f As DateTime, t As DateTime
         ' The default period is this month. Reconcile uses only the end date as its as-of date.
-        DorteNex.PeriodDates(DorteNex.ResolvePeriod(args, "this_month"), f, t, True)
+        SilaAgentText.PeriodDates(SilaAgentText.ResolvePeriod(args, "this_month"), f, t, True)
         Dim table As DataTable, title As String
         ' Any report value other than "reconcile" runs the comparison.
-        If DorteNex.Str(args, "report").ToLowerInvariant() = "reconcile" Then
+        If SilaAgentText.Str(args, "report").ToLowerInvariant() = "reconcile" Then
             ' Allowed is passed to the service, where Nothing means all branches.
             table = SilaBranchReportsService.ReconcileInterBranch(cs, t, allowed)
             title = "مطابقة جاري الفروع حتى " & t.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
         Else
-            table = SilaBranchReportsService.CompareBranches(cs, f, t, DorteNex.Bool(args, "exclude_interbranch", False), allowed)
+            table = SilaBranchReportsService.CompareBranches(cs, f, t, SilaAgentText.Bool(args, "exclude_interbranch", False), allowed)
             title = "مقارنة الفروع من " & f.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & " إلى " & t.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
         End If
         ' The same name-based hiding of Cost and Profit columns is used as in the project
@@ -587,7 +587,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
                 table.Columns.Remove(col)
             Next
         End If
-        Return SilaAgentToolResult.Text(title & vbLf & DorteNex.TableForModel(table, 40, 4000), table.Rows.Count)
+        Return SilaAgentToolResult.Text(title & vbLf & SilaAgentText.TableForModel(table, 40, 4000), table.Rows.Count)
     End Function
 
     ''' <summary>

@@ -305,7 +305,7 @@ Public NotInheritable Class VelratoAgentRuntime
         sb.AppendLine("معرّفات Telegram المسجلة (آخر 30):")
 
         For Each row As DataRow In dt.Rows
-            sb.AppendLine("• " & DorteNex.FormatCell(row("TelegramUserId")) & " ← " & DorteNex.FormatCell(row("UserName")) & " (" & DorteNex.FormatCell(row("Status")) & ") آخر دخول " & DorteNex.FormatCell(row("LastLoginAt")))
+            sb.AppendLine("• " & SilaAgentText.FormatCell(row("TelegramUserId")) & " ← " & SilaAgentText.FormatCell(row("UserName")) & " (" & SilaAgentText.FormatCell(row("Status")) & ") آخر دخول " & SilaAgentText.FormatCell(row("LastLoginAt")))
         Next
 
         sb.AppendLine("للاعتماد: /approve رقم_المعرّف — للإيقاف: /block رقم_المعرّف")
@@ -316,7 +316,7 @@ Public NotInheritable Class VelratoAgentRuntime
         SyncLock _syncRoot
             ' Only the latest trace per chat is kept, capped at 3500 characters. It lives in
             ' memory only, under the same lock as the /trace read.
-            _lastTrace(chatId) = DorteNex.Truncate(text, 3500)
+            _lastTrace(chatId) = SilaAgentText.Truncate(text, 3500)
         End SyncLock
     End Sub
 

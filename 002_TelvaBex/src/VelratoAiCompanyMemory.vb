@@ -33,9 +33,9 @@ Public NotInheritable Class VelratoAiCompanyMemory
         Return New SilaAgentTool With {
             .Name = "remember_fact",
             .Description = "يحفظ حقيقة عن الشركة أو طريقة عملها في ذاكرة alronor AI داخل قاعدة بيانات الشركة، لتُستعمل في كل محادثة لاحقة: الحساب الذي يقصدونه بكلمة ما، الخزينة أو الدفتر المعتاد، اسم مختصر لعميل، قاعدة عمل داخلية. استعملها حين يقول المستخدم «تذكّر…» أو حين يؤكد لك معلومة ستتكرر (اسأله «أحفظها؟» أولًا). المدير يحفظ للشركة كلها، وغيره لنفسه فقط. لا تحفظ أرقامًا متغيرة (أرصدة، مبيعات) ولا أسرارًا.",
-            .Schema = DorteNex.ObjectSchema(New JProperty() {
-                DorteNex.Prop("topic", "string", "موضوع قصير ثابت بالإنجليزية بلا مسافات، مثل electricity_account أو sales_cashbox (يحل محل الحقيقة السابقة بالموضوع نفسه).", Nothing),
-                DorteNex.Prop("fact", "string", "الحقيقة بجملة عربية قصيرة واضحة (حتى 300 حرف)، مثل: حساب مصروف الكهرباء هو «كهرباء ومياه» رقم 5101.", Nothing)},
+            .Schema = SilaAgentText.ObjectSchema(New JProperty() {
+                SilaAgentText.Prop("topic", "string", "موضوع قصير ثابت بالإنجليزية بلا مسافات، مثل electricity_account أو sales_cashbox (يحل محل الحقيقة السابقة بالموضوع نفسه).", Nothing),
+                SilaAgentText.Prop("fact", "string", "الحقيقة بجملة عربية قصيرة واضحة (حتى 300 حرف)، مثل: حساب مصروف الكهرباء هو «كهرباء ومياه» رقم 5101.", Nothing)},
                 New String() {"topic", "fact"}),
             .Handler = Function(ctx As SilaAgentToolContext, args As JObject) Task.FromResult(Remember(ctx, args))
         }
@@ -45,8 +45,8 @@ Public NotInheritable Class VelratoAiCompanyMemory
         Return New SilaAgentTool With {
             .Name = "forget_fact",
             .Description = "يحذف حقيقة محفوظة من ذاكرة alronor AI بموضوعها (حين يقول المستخدم إنها لم تعد صحيحة). حقائق الشركة يحذفها المدير فقط.",
-            .Schema = DorteNex.ObjectSchema(New JProperty() {
-                DorteNex.Prop("topic", "string", "موضوع الحقيقة كما حُفظ.", Nothing)},
+            .Schema = SilaAgentText.ObjectSchema(New JProperty() {
+                SilaAgentText.Prop("topic", "string", "موضوع الحقيقة كما حُفظ.", Nothing)},
                 New String() {"topic"}),
             .Handler = Function(ctx As SilaAgentToolContext, args As JObject) Task.FromResult(Forget(ctx, args))
         }
@@ -65,10 +65,10 @@ Public NotInheritable Class VelratoAiCompanyMemory
     End Function
 
     Private Shared Function Remember(ctx As SilaAgentToolContext, args As JObject) As SilaAgentToolResult
-        Dim key As String = TopicKey(DorteNex.Str(args, "topic"))
+        Dim key As String = TopicKey(SilaAgentText.Str(args, "topic"))
         ' Whitespace is collapsed before the length check, so the 300 limit counts the
         ' collapsed text.
-        Dim fact As String = Regex.Replace(DorteNex.Str(args, "fact"), "\s+", " ").Trim()
+        Dim fact As String = Regex.Replace(SilaAgentText.Str(args, "fact"), "\s+", " ").Trim()
         If key = "" OrElse fact = "" Then Return SilaAgentToolResult.Fail("حدد topic وfact.")
         ' Overlong facts are cut, not rejected, and the secret check below only sees the kept
         ' part.
@@ -91,7 +91,7 @@ Public NotInheritable Class VelratoAiCompanyMemory
     End Function
 
     Private Shared Function Forget(ctx As SilaAgentToolContext, args As JObject) As SilaAgentToolResult
-        Dim key As String = TopicKey(DorteNex.Str(args, "topic"))
+        Dim key As String = TopicKey(SilaAgentText.Str(args, "topic"))
         If key = "" Then Return SilaAgentToolResult.Fail("حدد topic.")
         ' The caller's own fact is always tried first; for GroupNo 1 the company fact with the
         ' same topic is removed too, so one call can clear both.

@@ -696,7 +696,7 @@ Public NotInheritable Class VelratoAiEngine
                     toolResults.Add(New JObject(
                         New JProperty("type", "tool_result"),
                         New JProperty("tool_use_id", use.Value(Of String)("id")),
-                        New JProperty("content", DorteNex.Truncate(If(toolResult.TextForModel, ""), ToolResultChars)),
+                        New JProperty("content", SilaAgentText.Truncate(If(toolResult.TextForModel, ""), ToolResultChars)),
                         New JProperty("is_error", Not toolResult.Succeeded)))
                 Next
 
@@ -795,7 +795,7 @@ Public NotInheritable Class VelratoAiEngine
 
             Dim shown = If(String.IsNullOrWhiteSpace(label), action, label.Trim())
             Dim ledger = If(SilaAgentCommitments.Current, New SilaAgentCommitments())
-            ledger.Progress("ينفّذ «" & DorteNex.Truncate(shown, 40) & "»…")
+            ledger.Progress("ينفّذ «" & SilaAgentText.Truncate(shown, 40) & "»…")
             Dim sw = Stopwatch.StartNew()
 
             Dim result As SilaProcessResult
@@ -843,12 +843,12 @@ Public NotInheritable Class VelratoAiEngine
             Throw
         Catch ex As Exception
             SilaAiRuntimeLogger.WriteFailure(context.LogContext, "silaai_tool:" & tool.Name, ex)
-            result = SilaAgentToolResult.Fail("حدث خطأ أثناء تنفيذ الأداة: " & DorteNex.Truncate(ex.Message, 300))
+            result = SilaAgentToolResult.Fail("حدث خطأ أثناء تنفيذ الأداة: " & SilaAgentText.Truncate(ex.Message, 300))
         End Try
         WriteEvent("SILAAI_TOOL_CALL", New Dictionary(Of String, Object) From {
             {"request_id", If(context.LogContext Is Nothing, "", context.LogContext.RequestId)},
             {"tool", tool.Name},
-            {"args", DorteNex.Truncate(input.ToString(Formatting.None), 1000)},
+            {"args", SilaAgentText.Truncate(input.ToString(Formatting.None), 1000)},
             {"duration_ms", duration.ElapsedMilliseconds},
             {"rows", result.RowCount},
             {"succeeded", result.Succeeded},
@@ -866,7 +866,7 @@ Public NotInheritable Class VelratoAiEngine
             End If
             For Each item In memory.Prompt.Messages
                 ' Each earlier message is cut to 400 characters before summarizing.
-                text.AppendLine(If(item.Role = SilaAiChatRole.User, "المستخدم: ", "المساعد: ") & DorteNex.Truncate(item.Text, 400))
+                text.AppendLine(If(item.Role = SilaAiChatRole.User, "المستخدم: ", "المساعد: ") & SilaAgentText.Truncate(item.Text, 400))
             Next
             Dim body = New JObject(
                 New JProperty("model", "claude-haiku-5-5"),

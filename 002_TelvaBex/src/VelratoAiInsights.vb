@@ -31,15 +31,15 @@ Public NotInheritable Class VelratoAiInsights
                 "إيصال أو فاتورة أو قيد («هل يوجد مثله؟»، «هل سجلته مرتين؟»)، أو حين ترى مستندًا " &
                 "قد يكون مكررًا. أعطِ رقم المستند ونوعه، أو الحساب والمبلغ مباشرة. قراءة فقط، " &
                 "بدفاتر المستخدم.",
-            .Schema = DorteNex.ObjectSchema(New JProperty() {
-                DorteNex.Prop("document", "string", "نوع المستند الأصلي.",
+            .Schema = SilaAgentText.ObjectSchema(New JProperty() {
+                SilaAgentText.Prop("document", "string", "نوع المستند الأصلي.",
                     New String() {"receipt", "payment", "invoice", "journal", "any"}),
-                DorteNex.Prop("document_no", "string",
+                SilaAgentText.Prop("document_no", "string",
                     "رقم المستند الظاهر (اختياري إن أعطيت account_id وamount).", Nothing),
-                DorteNex.Prop("account_id", "integer", "حساب الطرف (من find_account).", Nothing),
-                DorteNex.Prop("amount", "number", "المبلغ.", Nothing),
-                DorteNex.Prop("date", "string", "تاريخ المرجع yyyy-MM-dd (فارغ = اليوم).", Nothing),
-                DorteNex.Prop("days", "integer", "نصف نافذة البحث بالأيام (افتراضي 7، حتى 60).", Nothing)},
+                SilaAgentText.Prop("account_id", "integer", "حساب الطرف (من find_account).", Nothing),
+                SilaAgentText.Prop("amount", "number", "المبلغ.", Nothing),
+                SilaAgentText.Prop("date", "string", "تاريخ المرجع yyyy-MM-dd (فارغ = اليوم).", Nothing),
+                SilaAgentText.Prop("days", "integer", "نصف نافذة البحث بالأيام (افتراضي 7، حتى 60).", Nothing)},
                 New String() {"document"})
         }
         ' The search runs synchronously, and the result is wrapped in a completed task.
@@ -48,24 +48,24 @@ Public NotInheritable Class VelratoAiInsights
     End Function
 
     Private Shared Function Run(ctx As SilaAgentToolContext, args As JObject) As SilaAgentToolResult
-        Dim kind As String = DorteNex.Str(args, "document").ToLowerInvariant()
-        Dim account As Long = DorteNex.Int(args, "account_id", 0)
+        Dim kind As String = SilaAgentText.Str(args, "document").ToLowerInvariant()
+        Dim account As Long = SilaAgentText.Int(args, "account_id", 0)
         Dim amount As Decimal = SilaAiTools.DecimalArg(args, "amount")
         Dim onDate As Date = Date.Today
         Dim parsedDate As Date
         ' Only the exact yyyy-MM-dd form is accepted. Anything else silently keeps today as
         ' the reference date.
-        If Date.TryParseExact(DorteNex.Str(args, "date"), "yyyy-MM-dd",
+        If Date.TryParseExact(SilaAgentText.Str(args, "date"), "yyyy-MM-dd",
                               CultureInfo.InvariantCulture, DateTimeStyles.None, parsedDate) Then
             onDate = parsedDate
         End If
         ' The half-window is clamped to 1..60 days and defaults to 7. For example, 7 days
         ' around the reference date covers 15 calendar days, both ends inclusive.
-        Dim days As Integer = CInt(Math.Max(1, Math.Min(60, DorteNex.Int(args, "days", DefaultWindowDays))))
+        Dim days As Integer = CInt(Math.Max(1, Math.Min(60, SilaAgentText.Int(args, "days", DefaultWindowDays))))
         Dim excludeDoc As Long = 0
         Dim excludeSheet As Long = 0
 
-        Dim no As String = DorteNex.Str(args, "document_no")
+        Dim no As String = SilaAgentText.Str(args, "document_no")
         If no <> "" Then
             Dim origin As Similar = FindOrigin(ctx, kind, no)
             If origin Is Nothing Then Return SilaAgentToolResult.Fail(

@@ -19,7 +19,7 @@ Public NotInheritable Class VelratoAiUsage
         Return New SilaAgentTool With {
             .Name = "my_ai_usage",
             .Description = "يعرض استهلاك شركة المستخدم من alronor AI: المستوى (أساسي/بلس/برو)، وما استُهلك من حد الساعات الخمس والأسبوع والشهر، ومتى يتجدد كل حد. استعملها حين يسأل «كم استهلكت؟» أو «كم بقي من alronor AI؟» أو «متى يتجدد الحد؟». لا تقدّر الاستهلاك من عندك.",
-            .Schema = DorteNex.ObjectSchema(New JProperty() {}, New String() {}),
+            .Schema = SilaAgentText.ObjectSchema(New JProperty() {}, New String() {}),
             .Handler = Function(ctx As SilaAgentToolContext, args As JObject) Task.FromResult(Run())
         }
     End Function

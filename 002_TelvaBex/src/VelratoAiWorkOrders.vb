@@ -31,17 +31,17 @@ Public NotInheritable Class VelratoAiWorkOrders
             .Description = "يفتح أمر عمل «معلّقًا» كما في شاشة «أوامر العمل»: صناعي (منتج وكمية) أو خدمي " &
                 "(اسم ووصف العمل، والعميل اختياري). يعرض بطاقة بزر «فتح أمر العمل»؛ لا يُحفظ شيء قبل الضغط. " &
                 "للتعديل قبل الحفظ أعد النداء بـ replace_draft_id. الصرف على الأمر والإنجاز والإقفال من الشاشة.",
-            .Schema = DorteNex.ObjectSchema(New JProperty() {
-                DorteNex.Prop("type", "string", "industrial = أمر عمل صناعي، service = أمر عمل خدمي.",
+            .Schema = SilaAgentText.ObjectSchema(New JProperty() {
+                SilaAgentText.Prop("type", "string", "industrial = أمر عمل صناعي، service = أمر عمل خدمي.",
                                    {"industrial", "service"}),
-                DorteNex.Prop("item_id", "integer", "الصناعي: المنتج (find_item).", Nothing),
-                DorteNex.Prop("quantity", "number", "الصناعي: الكمية المطلوب إنتاجها.", Nothing),
-                DorteNex.Prop("unit_id", "integer", "الصناعي: الوحدة (اختياري؛ فارغ = الافتراضية).", Nothing),
-                DorteNex.Prop("customer_id", "integer", "الخدمي: حساب العميل (find_account) — اختياري كما في الشاشة؛ لا تسأل عنه إن لم يذكره المستخدم.", Nothing),
-                DorteNex.Prop("name", "string", "اسم أمر العمل (الخدمي يلزمه؛ الصناعي يُولَّد كما في الشاشة إن تُرك).", Nothing),
-                DorteNex.Prop("description", "string", "وصف العمل (اختياري).", Nothing),
-                DorteNex.Prop("cost_center_id", "integer", "مركز التكلفة (find_cost_center) إن طلبه المستخدم أو ألزمته الإعدادات.", Nothing),
-                DorteNex.Prop("replace_draft_id", "string", "لتعديل بطاقة معروضة: معرّفها.", Nothing)},
+                SilaAgentText.Prop("item_id", "integer", "الصناعي: المنتج (find_item).", Nothing),
+                SilaAgentText.Prop("quantity", "number", "الصناعي: الكمية المطلوب إنتاجها.", Nothing),
+                SilaAgentText.Prop("unit_id", "integer", "الصناعي: الوحدة (اختياري؛ فارغ = الافتراضية).", Nothing),
+                SilaAgentText.Prop("customer_id", "integer", "الخدمي: حساب العميل (find_account) — اختياري كما في الشاشة؛ لا تسأل عنه إن لم يذكره المستخدم.", Nothing),
+                SilaAgentText.Prop("name", "string", "اسم أمر العمل (الخدمي يلزمه؛ الصناعي يُولَّد كما في الشاشة إن تُرك).", Nothing),
+                SilaAgentText.Prop("description", "string", "وصف العمل (اختياري).", Nothing),
+                SilaAgentText.Prop("cost_center_id", "integer", "مركز التكلفة (find_cost_center) إن طلبه المستخدم أو ألزمته الإعدادات.", Nothing),
+                SilaAgentText.Prop("replace_draft_id", "string", "لتعديل بطاقة معروضة: معرّفها.", Nothing)},
                 New String() {"type"}),
             .Kind = SilaAgentToolKind.ConfirmRequired,
             .IsAvailable = Function(ctx) Licensed() AndAlso SilaAiAccess.CanListed(ctx.Session, "workorders.order.create"),
@@ -61,24 +61,24 @@ Public NotInheritable Class VelratoAiWorkOrders
     End Function
 
     Private Shared Function Prepare(ctx As SilaAgentToolContext, args As JObject) As SilaAgentToolResult
-        Dim type = DorteNex.Str(args, "type").ToLowerInvariant()
+        Dim type = SilaAgentText.Str(args, "type").ToLowerInvariant()
         If type <> "industrial" AndAlso type <> "service" Then
             Return SilaAgentToolResult.Fail("type يجب أن يكون industrial أو service.")
         End If
         Dim order As New JObject() From {{"kind", "work_order"}, {"type", type}}
         ' Name and description are trimmed and then truncated to 200 and 500 characters.
-        Dim name = DorteNex.Truncate(DorteNex.Str(args, "name").Trim(), 200)
-        Dim desc = DorteNex.Truncate(DorteNex.Str(args, "description").Trim(), 500)
+        Dim name = SilaAgentText.Truncate(SilaAgentText.Str(args, "name").Trim(), 200)
+        Dim desc = SilaAgentText.Truncate(SilaAgentText.Str(args, "description").Trim(), 500)
         Dim cn = ctx.ConnectionString
 
         If type = "industrial" Then
             ' صناعي: المنتج المصنّع بوحدته + الكمية.
-            Dim itemId = DorteNex.Int(args, "item_id", 0L)
+            Dim itemId = SilaAgentText.Int(args, "item_id", 0L)
             Dim quantity = SilaAiTools.DecimalArg(args, "quantity")
             If itemId <= 0 OrElse quantity <= 0D Then
                 Return SilaAgentToolResult.Fail("الأمر الصناعي يحتاج المنتج (item_id) والكمية.")
             End If
-            Dim unitId = DorteNex.Int(args, "unit_id", 0L)
+            Dim unitId = SilaAgentText.Int(args, "unit_id", 0L)
             ' Deleted items, items whose ItemType is '1' and units with a non-positive factor
             ' are excluded. Without unit_id, the default unit wins, then the smallest factor,
             ' then the lowest UnitID. @u is always sent but only used when unit_id > 0.
@@ -106,7 +106,7 @@ Public NotInheritable Class VelratoAiWorkOrders
             order("item_name") = Convert.ToString(iRows.Rows(0)("ItemName"), Globalization.CultureInfo.InvariantCulture).Trim()
         Else
             ' خدمي: حساب عميل اختياري كما في الشاشة — لا نشترطه هنا ولا نسأل عنه إن لم يذكره المستخدم.
-            Dim cust = DorteNex.Int(args, "customer_id", 0L)
+            Dim cust = SilaAgentText.Int(args, "customer_id", 0L)
             If cust > 0L Then
                 Dim cRows = SilaSqlExecutor.ExecuteLookup(
                     "SELECT TOP(1) ISNULL(TreeName,N'') N FROM dbo.TblTree WHERE TreeID=@a AND ISNULL(Del,0)<>1",
@@ -130,7 +130,7 @@ Public NotInheritable Class VelratoAiWorkOrders
         If desc <> "" Then order("description") = desc
 
         ' مركز التكلفة: يلزم فقط إن طلبته إعدادات الشركة (ألزمته الشاشة تحت أمن ChangeTreeCost).
-        Dim costCenter = DorteNex.Int(args, "cost_center_id", 0L)
+        Dim costCenter = SilaAgentText.Int(args, "cost_center_id", 0L)
         ' The same cost-centre check runs again in HandleAction at confirmation, because
         ' settings or permissions can change after the card is shown.
         Dim probCc = CostCenterProblem(ctx.Session, costCenter)
@@ -139,7 +139,7 @@ Public NotInheritable Class VelratoAiWorkOrders
 
         Dim replaceId As Guid
         ' A missing or unparsable id leaves replaceId as Guid.Empty.
-        Guid.TryParse(DorteNex.Str(args, "replace_draft_id"), replaceId)
+        Guid.TryParse(SilaAgentText.Str(args, "replace_draft_id"), replaceId)
         Dim entry As New SilaAiPendingDraftStore.Entry() With {
             .DraftId = Guid.NewGuid(),
             .ChatId = ctx.ChatId,
@@ -261,7 +261,7 @@ Public NotInheritable Class VelratoAiWorkOrders
                 "", 1, "silaai_work_order_opened", "", "", "", "application/pdf")
         Catch ex As Exception
             Dim fail = If(TypeOf ex Is System.Reflection.TargetInvocationException AndAlso ex.InnerException IsNot Nothing, ex.InnerException, ex)
-            Return SilaProcessResult.CreateFailure("لم يُفتح أمر العمل: " & DorteNex.Truncate(fail.Message, 200), "")
+            Return SilaProcessResult.CreateFailure("لم يُفتح أمر العمل: " & SilaAgentText.Truncate(fail.Message, 200), "")
         End Try
     End Function
 

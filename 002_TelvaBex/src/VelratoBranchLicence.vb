@@ -335,7 +335,7 @@ Public NotInheritable Class VelratoBranchLicence
             .SeenUtc = grant.SeenUtc
         }
         Dim licenceEnvironment As New SilaOfflineLicenceEnvironment With {
-            .VelratoProductName = grant.Product,
+            .SilaProductName = grant.Product,
             .MachineHash = machineHash,
             .UtcNow = Function() utcNow,
             .SavedStatePrecedesCloneMark = cloneRule

@@ -88,7 +88,7 @@ Partial Friend NotInheritable Class SilaCashierAgentHost
                     rpt.Parameters("ItemName").Value = table.Rows(i)("ItemName").ToString()
                     rpt.Parameters("FatoraKmia").Value = table.Rows(i)("FatoraKmia").ToString()
                     rpt.Parameters("UserName").Value = userName
-                    plan.Slips.Add(New OfflineSlip() With {.VelratoPrinter = printerNames(i), .Role = "kitchen", .Report = rpt})
+                    plan.Slips.Add(New OfflineSlip() With {.SilaPrinter = printerNames(i), .Role = "kitchen", .Report = rpt})
                 End If
             Next
         Else
@@ -119,7 +119,7 @@ Partial Friend NotInheritable Class SilaCashierAgentHost
                     rpt.DataSource = device
                     rpt.Parameters("FatoraNote").Value = note
                     rpt.Parameters("UserName").Value = userName
-                    plan.Slips.Add(New OfflineSlip() With {.VelratoPrinter = item1.Item2, .Role = "kitchen", .Report = rpt})
+                    plan.Slips.Add(New OfflineSlip() With {.SilaPrinter = item1.Item2, .Role = "kitchen", .Report = rpt})
                 End If
             Next
         End If
@@ -153,7 +153,7 @@ Partial Friend NotInheritable Class SilaCashierAgentHost
                     rpt.Parameters("BarNote").Value = If(barPrinters.Count > 1, "يوجد أصـنـاف أخرى لـهذه الـطلبيــة", "")
                     rpt.Parameters("UserName").Value = userName
                     rpt.DataSource = device
-                    plan.Slips.Add(New OfflineSlip() With {.VelratoPrinter = barPrinter, .Role = "bar", .Report = rpt})
+                    plan.Slips.Add(New OfflineSlip() With {.SilaPrinter = barPrinter, .Role = "bar", .Report = rpt})
                 End If
             End If
         Next

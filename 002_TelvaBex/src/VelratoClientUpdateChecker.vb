@@ -36,7 +36,7 @@ Public NotInheritable Class VelratoClientUpdateChecker
     Public Shared Function CheckNow() As SilaClientUpdateOffer
         Try
             ' المنتجات غير سيلا لا تُفحص.
-            If Not SilaUpdateProductPolicy.IsVelratoProduct() Then Return Nothing
+            If Not SilaUpdateProductPolicy.IsSilaProduct() Then Return Nothing
 
             ' شرطان للفحص اليدوي: الحزمة الميدوية نشطة (رخصة سحابية) + نوع الاشتراك خدمي (SS / اشتراك).
             If Not IsEligibleSubscriptionLicense() Then
@@ -131,7 +131,7 @@ Public NotInheritable Class VelratoClientUpdateChecker
             If VelratoBranchMode.IsBranchDatabase Then Return
 
             ' المنتجات غير سيلا لا تُفحص.
-            If Not SilaUpdateProductPolicy.IsVelratoProduct() Then Return
+            If Not SilaUpdateProductPolicy.IsSilaProduct() Then Return
             ' شرط كامل: نسخة سحابية + اشتراك خدمي (Subscription/SS) + اشتراك غير منتهي.
             If Not IsEligibleSubscriptionLicense() Then Return
             SyncLock StartSync

@@ -223,7 +223,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
         Dim key As String = SnapshotApproveKey(mode)
         If String.IsNullOrEmpty(key) Then Return False
         Return _snapshot.Can(key) OrElse _
-               (SilaOfflineActor.IsVelratoAdministrator(_userNo))
+               (SilaOfflineActor.IsSilaAdministrator(_userNo))
     End Function
 
     ''' <summary>

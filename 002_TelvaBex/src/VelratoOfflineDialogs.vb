@@ -184,7 +184,7 @@ Public NotInheritable Class VelratoOfflineDialogs
         ' Read once so the date, time, day name and message text all agree.
         Dim [when] As Date = System.DateTime.Now
         ' Invariant culture keeps the user number in Western digits whatever the UI culture.
-        Dim whoWord As String = If(SilaOfflineActor.IsVelratoAdministrator(userNo), "المستخدم Administrator", "المستخدم رقم " & userNo.ToString(System.Globalization.CultureInfo.InvariantCulture))
+        Dim whoWord As String = If(SilaOfflineActor.IsSilaAdministrator(userNo), "المستخدم Administrator", "المستخدم رقم " & userNo.ToString(System.Globalization.CultureInfo.InvariantCulture))
         ' The time is cut to whole seconds; the day name follows the current culture, and the
         ' timestamp in the message uses the invariant culture. A null computer name or version
         ' becomes empty.

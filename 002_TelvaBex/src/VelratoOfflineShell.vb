@@ -253,7 +253,7 @@ Public NotInheritable Class VelratoOfflineShell
             ' Non-administrators also need a login verifier file, for example login\42.vrf for
             ' user 42.
             Return IO.File.Exists(IO.Path.Combine(storeFolder, VelratoOfflineSnapshot.FileName(userNo).Replace("/"c, "\"c))) AndAlso
-                   (SilaOfflineActor.IsVelratoAdministrator(userNo) OrElse
+                   (SilaOfflineActor.IsSilaAdministrator(userNo) OrElse
                     IO.File.Exists(IO.Path.Combine(storeFolder, "login", userNo.ToString(CultureInfo.InvariantCulture) & ".vrf")))
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             ' Any failure, including invalid path characters, reads as no offline data.
@@ -312,7 +312,7 @@ Public NotInheritable Class VelratoOfflineShell
             userName = String.Empty
         End Try
         ' Administrators always open under the fixed name "Administrator", whatever UserDr holds.
-        If SilaOfflineActor.IsVelratoAdministrator(userNo) Then userName = "Administrator"
+        If SilaOfflineActor.IsSilaAdministrator(userNo) Then userName = "Administrator"
         Dim session As SilaOfflineSession = BuildSession(VelratoOfflineStore.DefaultRoot(), SilaOfflineDesk.CurrentCompanyKey(), userNo, userName)
         If session IsNot Nothing Then SilaOfflineDesk.OpenDesk(session)
     End Sub
@@ -406,7 +406,7 @@ Public NotInheritable Class VelratoOfflineShell
             End If
             ' For non-administrators, the user-0 snapshot is also saved. Its failure is only
             ' traced.
-            If Not SilaOfflineActor.IsVelratoAdministrator(userNo) Then
+            If Not SilaOfflineActor.IsSilaAdministrator(userNo) Then
                 Try
                     SilaOfflineSnapshotBuilder.Build(connectionString, 0, branchId, cancel, Nothing).Save(store)
                 Catch ex As SilaOfflineSnapshotException

@@ -183,7 +183,7 @@ Public NotInheritable Class VelratoReferenceSession
         Dim groupFilter As String = " WHERE ISNULL(ProgGroupNo,0)=0"
         ' The administrator has no TblSecurity row. UserDt and UserDr stay Nothing, and readers
         ' must allow for that.
-        If SilaOfflineActor.IsVelratoAdministrator(userNo) Then
+        If SilaOfflineActor.IsSilaAdministrator(userNo) Then
             TelvaBexModule.UserDt = Nothing
             TelvaBexModule.UserDr = Nothing
             TelvaBexModule.UserCaption = "Administrator"
