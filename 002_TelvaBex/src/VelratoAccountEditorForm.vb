@@ -1242,7 +1242,7 @@ Friend Class VelratoAccountEditorForm
                 context.TreeLevel = context.TreeParentLevel + 1
                 context.TreeType = Convert.ToString(parent("TreeType"), Globalization.CultureInfo.CurrentCulture).Trim()
                 targetName = context.TreeParentNum & " - " & Convert.ToString(parent("TreeName"), Globalization.CultureInfo.CurrentCulture)
-                Using connection As New Data.SqlClient.SqlConnection(context.ConnectionString)
+                Using connection As New System.Data.SqlClient.SqlConnection(context.ConnectionString)
                     connection.Open()
                     Dim parentError As String =
                         VelratoTreeImportProfile.CheckParentById(

@@ -338,7 +338,7 @@ Public NotInheritable Class VelratoBranchProfileStore
             Return ReadFile(FilePath)
         Catch ex As Exception When TypeOf ex Is CryptographicException OrElse
                                    TypeOf ex Is Runtime.Serialization.SerializationException OrElse
-                                   TypeOf ex Is Xml.XmlException
+                                   TypeOf ex Is System.Xml.XmlException
             Trace.WriteLine("Branch profile unreadable, replacing it: " & ex.GetType().Name)
             unreadable = True
             Return New List(Of SilaBranchProfileRecord)()

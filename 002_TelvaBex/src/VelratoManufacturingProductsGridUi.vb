@@ -820,7 +820,7 @@ Public NotInheritable Class VelratoManufacturingProductsGridUi
     End Sub
 
     Private Sub AddCostEffectCommand()
-        Dim icons As New ComponentModel.ComponentResourceManager(GetType(VelratoManufacturingVisuals))
+        Dim icons As New System.ComponentModel.ComponentResourceManager(GetType(VelratoManufacturingVisuals))
         ' Built as a Contributions command and then renamed. SetEditable and the Contributions
         ' lookup find it by its new name, and it raises "CostEffect" with no row.
         Dim button As New VelratoManufacturingProductCommand("Contributions")

@@ -225,7 +225,7 @@ Public NotInheritable Class VelratoServiceInstaller
                 End While
                 Return process.ExitCode
             End Using
-        Catch ex As ComponentModel.Win32Exception When ex.NativeErrorCode = 1223
+        Catch ex As System.ComponentModel.Win32Exception When ex.NativeErrorCode = 1223
             Return 5
         End Try
     End Function
@@ -464,7 +464,7 @@ Public NotInheritable Class VelratoServiceInstaller
                 process.WaitForExit()
                 Return process.ExitCode
             End Using
-        Catch ex As ComponentModel.Win32Exception When ex.NativeErrorCode = 1223
+        Catch ex As System.ComponentModel.Win32Exception When ex.NativeErrorCode = 1223
             Return 5
         End Try
     End Function
