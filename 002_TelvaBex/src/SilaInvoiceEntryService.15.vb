@@ -4,7 +4,6 @@ Imports System.Text.RegularExpressions
 
 Partial Public NotInheritable Class SilaInvoiceEntryService
 
-
     Private Class SilaInvoiceSheetInfo
 
         Public Property SheetId As Integer

@@ -21,14 +21,12 @@ Partial Friend NotInheritable Class SilaCashierAgentHost
     Public Const StopEventName As String = "Local\VelratoCashierAgentStop"
     Public Const TrayText As String = "مساعد كاشير سيلا ويب"
 
-
     Private Shared _context As ApplicationContext
     Private Shared _tray As NotifyIcon
     Private Shared _stopEvent As Threading.EventWaitHandle
     Private Shared _uiTimer As Timer
     Private Shared _statusForm As SilaCashierAgentStatusForm
     Private Shared _startedUtc As DateTime
-
 
     ''' <summary>
     ''' 12 × 1024 × 1024 = 12,582,912 bytes.

@@ -1,6 +1,5 @@
 Partial Public NotInheritable Class SilaFinancialStatementsService
 
-
     Private Shared Function BuildPerformance(result As SilaFinancialStatementPackageResult,
                                              request As SilaFinancialStatementRequest,
                                              accounts As Dictionary(Of Long, AccountInfo),

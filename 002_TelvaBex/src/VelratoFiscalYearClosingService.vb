@@ -3,8 +3,6 @@ Imports System.Globalization
 
 Partial Public NotInheritable Class SilaFiscalYearClosingService
 
-
-
     ''' <summary>
     ''' Builds the readiness report one step at a time. Any exception, including the null-request
     ''' check, is caught below and becomes a TECHNICAL step, so callers always get a completed

@@ -2,7 +2,6 @@ Imports System.Data.SqlClient
 
 Partial Public NotInheritable Class SilaItemMasterMigrationService
 
-
     Private Shared Sub EnsureFinalKeysAndIndexes(connection As SqlConnection, transaction As SqlTransaction)
         ' A code made only of spaces counts as missing, just like NULL.
         If ToInteger(ExecuteScalar(connection, transaction, "SELECT COUNT(*) FROM dbo.TblItem WHERE ItemCode IS NULL OR LEN(LTRIM(RTRIM(ItemCode)))=0")) <> 0 Then Throw New InvalidOperationException("ITEM_MASTER_ITEM_CODE_REQUIRED")

@@ -155,7 +155,6 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         End If
     End Sub
 
-
     ''' <summary>
     ''' A ready result is cached as DateTime.MaxValue and never queried again until reset. A
     ''' not-ready result is stored with its UTC time and rechecked after 30 seconds.

@@ -4,8 +4,6 @@ Imports Newtonsoft.Json.Linq
 Partial Public NotInheritable Class SilaOfflineDeskController
     Implements IDisposable
 
-
-
     Public Function ReadDetails(seq As Long) As SilaDeskDetails
         Dim store As VelratoOfflineStore = AcquireStore()
         If store Is Nothing Then Return Nothing

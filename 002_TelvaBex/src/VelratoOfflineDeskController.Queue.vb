@@ -6,9 +6,6 @@ Imports ZaldaTor
 Partial Public NotInheritable Class SilaOfflineDeskController
     Implements IDisposable
 
-
-
-
     ''' <summary>
     ''' A blank code gives no text, and any code not in the table reads as saved and awaiting the
     ''' accountant.

@@ -1,8 +1,6 @@
 Partial Public NotInheritable Class SilaOfflineDeskController
     Implements IDisposable
 
-
-
 #Region "Mode map"
 
     ''' <summary>

@@ -3,7 +3,6 @@ Option Strict On
 
 Partial Public Module SilaPayrollService
 
-
     ''' <summary>
     ''' Returns active components whose date range overlaps the period, grouped by employee
     ''' TreeID. A NULL DateFrom or DateTo counts as open-ended. Each list keeps the query order

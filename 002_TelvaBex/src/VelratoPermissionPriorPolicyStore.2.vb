@@ -4,7 +4,6 @@ Imports System.Runtime.CompilerServices
 
 Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
 
-
     Private Shared Function CurrentNativeGenerationInTransaction(connection As SqlConnection,
                                                                  transaction As SqlTransaction,
                                                                  userNo As Long) As String

@@ -5,7 +5,6 @@ Imports Newtonsoft.Json.Linq
 
 Partial Public NotInheritable Class SilaWebPrints
 
-
     ' ===== أسماء ملفات PDF =====
 
     ''' <summary>ضمان أن تكون أحرف اسم الملف مقبولة في Windows والمتصفحات.</summary>

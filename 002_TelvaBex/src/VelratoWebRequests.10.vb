@@ -6,7 +6,6 @@ Imports Newtonsoft.Json.Linq
 
 Partial Public NotInheritable Class SilaWebRequests
 
-
     Private Shared Function ImportParse(c As SqlConnection, tx As SqlTransaction, user As WebUser, body As JObject) As Outcome
         Allow(body, "", "version", "client_time", "file_name", "content_base64")
         RequireImportLicense()

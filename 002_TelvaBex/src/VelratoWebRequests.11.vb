@@ -2,7 +2,6 @@ Imports Newtonsoft.Json.Linq
 
 Partial Public NotInheritable Class SilaWebRequests
 
-
 #Region "Accounts pane cards"
 
     ''' <summary>The outcome of a card edit: the applied and pending fields are recorded with

@@ -13,7 +13,6 @@ Partial Public NotInheritable Class SilaWebRequests
 
     ' The desktop edit allowlists.
 
-
     ''' <summary>Branch edit/delete of a landed reservation receipt: the
     ''' desktop staff's own write admitted through the web command. The rights
     ''' check runs at the boundary.</summary>

@@ -3,7 +3,6 @@ Imports Newtonsoft.Json.Linq
 
 Partial Public NotInheritable Class SilaWebRequests
 
-
     Private Shared Function CreateGeneralCard(ByVal c As SqlClient.SqlConnection,
             ByVal tx As SqlClient.SqlTransaction, ByVal user As WebUser,
             ByVal body As JObject) As Outcome

@@ -5,8 +5,6 @@ Imports Newtonsoft.Json.Linq
 
 Partial Public NotInheritable Class SilaWebRequests
 
-
-
     Private Shared Function ExpiryDatesEnabled(c As SqlConnection, tx As SqlTransaction) As Boolean
         If CountOf(c, tx, "SELECT CASE WHEN COL_LENGTH(N'dbo.TblProgSetting',N'UseItemExpiryDates') IS NULL THEN 0 ELSE 1 END") = 1 Then
             ' Only the first global row (ProgGroupNo null or 0, lowest IDNumber) is read.

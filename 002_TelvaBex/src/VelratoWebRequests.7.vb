@@ -6,12 +6,7 @@ Imports Newtonsoft.Json.Linq
 
 Partial Public NotInheritable Class SilaWebRequests
 
-
 #Region " Header fields "
-
-
-
-
 
 #End Region
 

@@ -2,7 +2,6 @@ Imports System.Globalization
 
 Partial Public NotInheritable Class SilaWebRequests
 
-
     Private Shared Function PayloadSaleCost(ByVal c As SqlClient.SqlConnection,
                                             ByVal tx As SqlClient.SqlTransaction,
                                             ByVal body As Newtonsoft.Json.Linq.JObject) As Decimal
