@@ -24,7 +24,7 @@ Partial Public NotInheritable Class SilaItemMasterMigrationService
     ''' This only checks that each column exists, not its type or nullability. An empty array
     ''' returns True.
     ''' </summary>
-    Private Shared Function RequiredColumnsExist(connection As SqlClient.SqlConnection, transaction As SqlClient.SqlTransaction, tableName As String, columnNames As String()) As Boolean
+    Private Shared Function RequiredColumnsExist(connection As SqlClient.SqlConnection, transaction As SqlClient.SqlTransaction, tableName As String, ParamArray columnNames As String()) As Boolean
         For Each columnName As String In columnNames
             If Not ColumnExists(connection, transaction, tableName, columnName) Then Return False
         Next columnName

@@ -3,7 +3,7 @@ Imports System.Text.RegularExpressions
 ''' <summary>
 ''' ثوابت مركزية صغيرة للمصطلحات الاصطلاحية والتطبيع اللفظي.
 ''' </summary>
-Public NotInheritable Class VelratoCanonicalTerms
+Partial Public NotInheritable Class VelratoCanonicalTerms
     Private Shared ReadOnly CostTerms() As String = {"تكلفة", "تكلفه", "كلفة", "كلفه", "سعر التكلفة", "سعر التكلفه", "قيمة المخزون", "قيمه المخزون"}
     Private Shared ReadOnly NumberWordMap As New Dictionary(Of String, Decimal)(StringComparer.OrdinalIgnoreCase) From {
         {"صفر", 0D},
