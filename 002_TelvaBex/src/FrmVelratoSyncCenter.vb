@@ -156,9 +156,9 @@ Partial Public Class FrmVelratoSyncCenter
                 StatusLabel.Text = "اعتماد " & (position + 1).ToString() & " من " & ordered.Count.ToString() & "..."
 
                 'Each approval runs off the screen thread.
-                Dim outcome As VelratoWebRequests.SilaWebBatchApproveResult = Await Task.Run(Function()
+                Dim outcome As SilaWebRequests.SilaWebBatchApproveResult = Await Task.Run(Function()
                                                                                               If TestApproveRequest IsNot Nothing Then
-                                                                                                  Dim result As New VelratoWebRequests.SilaWebBatchApproveResult()
+                                                                                                  Dim result As New SilaWebRequests.SilaWebBatchApproveResult()
                                                                                                   result.Approved = TestApproveRequest(documentId)
                                                                                                   Return result
                                                                                               End If

@@ -4,8 +4,6 @@ Imports System.Text.RegularExpressions
 
 Partial Public NotInheritable Class SilaInvoiceEntryService
 
-    Private Shared ReadOnly CarStatusKinds As Integer()
-
     Private Class SilaInvoiceSheetInfo
 
         Public Property SheetId As Integer

@@ -1242,7 +1242,7 @@ Friend Class VelratoAccountEditorForm
                 context.TreeLevel = context.TreeParentLevel + 1
                 context.TreeType = Convert.ToString(parent("TreeType"), Globalization.CultureInfo.CurrentCulture).Trim()
                 targetName = context.TreeParentNum & " - " & Convert.ToString(parent("TreeName"), Globalization.CultureInfo.CurrentCulture)
-                Using connection As New Data.SqlClient.SqlConnection(context.ConnectionString)
+                Using connection As New System.Data.SqlClient.SqlConnection(context.ConnectionString)
                     connection.Open()
                     Dim parentError As String =
                         VelratoTreeImportProfile.CheckParentById(
@@ -1707,7 +1707,7 @@ Friend Class VelratoAccountEditorForm
             If _settlementAccount Then
                 Dim settlementId As Long = CLng([OBJ].ToDec(ShiftSettlementTreeID.Text, Nothing))
                 ShiftSettlementTreeName.Text = If(settlementId = 0, "",
-                                                  VelratoShiftService.GetTreeDisplayName(settlementId))
+                                                  SilaShiftService.GetTreeDisplayName(settlementId))
             End If
         End Using
         ' The snapshot is taken after the loading block, so the baseline holds exactly what the

@@ -1,7 +1,4 @@
-Partial Public NotInheritable Class VelratoFinancialStatementsService
-
-    Private Const PriorUnclosedLineCode As String = "EQUITY_PRIOR_UNCLOSED"
-    Private Const PriorUnclosedCaption As String = "أرباح (خسائر) سنوات سابقة غير مقفلة"
+Partial Public NotInheritable Class SilaFinancialStatementsService
 
     Private Shared Function BuildPerformance(result As SilaFinancialStatementPackageResult,
                                              request As SilaFinancialStatementRequest,

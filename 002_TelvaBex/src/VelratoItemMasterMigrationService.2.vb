@@ -1,8 +1,6 @@
 Imports System.Data.SqlClient
 
-Partial Public NotInheritable Class VelratoItemMasterMigrationService
-
-    Public Const MigrationKey As String = "InventoryItemMasterV1"
+Partial Public NotInheritable Class SilaItemMasterMigrationService
 
     Private Shared Sub EnsureFinalKeysAndIndexes(connection As SqlConnection, transaction As SqlTransaction)
         ' A code made only of spaces counts as missing, just like NULL.

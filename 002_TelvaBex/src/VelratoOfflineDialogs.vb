@@ -178,13 +178,13 @@ Public NotInheritable Class VelratoOfflineDialogs
     ''' administrator is named as such, any other user by number.
     ''' Returns the result of adding the row.
     ''' </summary>
-    Public Shared Function RecordAcceptance(ByVal dao As VelratoDataAccess, ByVal userNo As Long, ByVal computerName As String, ByVal versionText As String) As String
+    Public Shared Function RecordAcceptance(ByVal dao As SilaDataAccess, ByVal userNo As Long, ByVal computerName As String, ByVal versionText As String) As String
         ' Nothing is written without data access; the caller gets this text instead.
         If dao Is Nothing Then Return "no connection"
         ' Read once so the date, time, day name and message text all agree.
         Dim [when] As Date = System.DateTime.Now
         ' Invariant culture keeps the user number in Western digits whatever the UI culture.
-        Dim whoWord As String = If(SilaOfflineActor.IsVelratoAdministrator(userNo), "المستخدم Administrator", "المستخدم رقم " & userNo.ToString(System.Globalization.CultureInfo.InvariantCulture))
+        Dim whoWord As String = If(SilaOfflineActor.IsSilaAdministrator(userNo), "المستخدم Administrator", "المستخدم رقم " & userNo.ToString(System.Globalization.CultureInfo.InvariantCulture))
         ' The time is cut to whole seconds; the day name follows the current culture, and the
         ' timestamp in the message uses the invariant culture. A null computer name or version
         ' becomes empty.

@@ -1,9 +1,7 @@
 Option Explicit On
 Option Strict On
 
-Partial Public Module VelratoPayrollService
-
-    Public Const RowProblem As String = "Problem"
+Partial Public Module SilaPayrollService
 
     ''' <summary>
     ''' Returns active components whose date range overlaps the period, grouped by employee

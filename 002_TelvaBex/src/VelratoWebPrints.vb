@@ -3,13 +3,7 @@ Imports System.Globalization
 Imports System.IO
 Imports Newtonsoft.Json.Linq
 
-Partial Public NotInheritable Class VelratoWebPrints
-
-    ''' <summary>
-    ''' Sheet document types whose invoices may get a delivery note appended. All other types always
-    ''' print the invoice alone.
-    ''' </summary>
-    Private Shared ReadOnly DeliveryNoteTypes As Long()
+Partial Public NotInheritable Class SilaWebPrints
 
     ' ===== أسماء ملفات PDF =====
 

@@ -1,12 +1,6 @@
 Imports Newtonsoft.Json.Linq
 
-Partial Public NotInheritable Class VelratoWebRequests
-
-    Friend Const DesktopCardDeletedCode As String = "WEB_DESKTOP_CARD_DELETED"
-    Friend Const DesktopCardStoppedCode As String = "WEB_DESKTOP_CARD_STOPPED"
-    Friend Const DesktopCardNoRightCode As String = "WEB_DESKTOP_CARD_NO_RIGHT"
-    Friend Shared ReadOnly AccountCardFields As CardField()
-    Friend Shared ReadOnly ItemCategoryField As CardField
+Partial Public NotInheritable Class SilaWebRequests
 
 #Region "Accounts pane cards"
 

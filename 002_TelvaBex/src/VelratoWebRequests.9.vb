@@ -1,11 +1,6 @@
 Imports System.Globalization
 
-Partial Public NotInheritable Class VelratoWebRequests
-
-    ''' <summary>
-    ''' This is the field list allowed in a first-version currency envelope.
-    ''' </summary>
-    Private Shared ReadOnly CurrencyFields As String()
+Partial Public NotInheritable Class SilaWebRequests
 
     Private Shared Function PayloadSaleCost(ByVal c As SqlClient.SqlConnection,
                                             ByVal tx As SqlClient.SqlTransaction,
