@@ -493,9 +493,9 @@ Public NotInheritable Class SilaBranchSetupService
         Public Property Prefix As String = ""
         Public Property State As String = ""
         Public Property CategoryIds As String = ""
-        <ComponentModel.Browsable(False)>
+        <System.ComponentModel.Browsable(False)>
         Public Property AllowsCategories As Boolean
-        <ComponentModel.Browsable(False)>
+        <System.ComponentModel.Browsable(False)>
         Public Property Exists As Boolean                 ' للفرع دفتره بالفعل — استثناء تصريحي
     End Class
 
@@ -505,7 +505,7 @@ Public NotInheritable Class SilaBranchSetupService
         Public Property SourceGroupNo As Long
         Public Property SourceName As String = ""
         Public Property NewName As String = ""
-        <ComponentModel.Browsable(False)>
+        <System.ComponentModel.Browsable(False)>
         Public Property CreatedGroupNo As Long
     End Class
 
@@ -514,9 +514,9 @@ Public NotInheritable Class SilaBranchSetupService
         Public Property UserName As String = ""
         Public Property Password As String = ""
         Public Property RoleName As String = ""
-        <ComponentModel.Browsable(False)>
+        <System.ComponentModel.Browsable(False)>
         Public Property CreatedUserNo As Long
-        <ComponentModel.Browsable(False)>
+        <System.ComponentModel.Browsable(False)>
         Public Property Outcome As String = ""
     End Class
 
@@ -533,9 +533,9 @@ Public NotInheritable Class SilaBranchSetupService
         Public Property StoreID As Long
         Public Property StoreName As String = ""
         Public Property CashboxTreeID As Long
-        Public Property Books As New ComponentModel.BindingList(Of BookPlan)
-        Public Property Groups As New ComponentModel.BindingList(Of GroupPlan)
-        Public Property Users As New ComponentModel.BindingList(Of UserPlan)
+        Public Property Books As New System.ComponentModel.BindingList(Of BookPlan)
+        Public Property Groups As New System.ComponentModel.BindingList(Of GroupPlan)
+        Public Property Users As New System.ComponentModel.BindingList(Of UserPlan)
     End Class
 
     ''' <summary>

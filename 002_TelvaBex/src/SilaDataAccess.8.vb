@@ -152,7 +152,7 @@ Partial Public Class SilaDataAccess
                End Sub
     End Function
 
-    Public Async Function SaveInvoiceBetweenTables(
+    Friend Async Function SaveInvoiceBetweenTables(
             Frm As System.Windows.Forms.Control,
             tbl As String,
             Optional lease As SilaBranchInvoiceLease = Nothing,
@@ -312,7 +312,7 @@ Partial Public Class SilaDataAccess
             End Function)
     End Function
 
-    Public Async Function BeginInvoiceLineEntry(
+    Friend Async Function BeginInvoiceLineEntry(
             request As SilaInvoiceLineEntryRequest,
             fieldValues As List(Of KeyValuePair(Of String, Object)),
             cancellationToken As CancellationToken) As Task(Of SilaInvoiceLineEntrySession)
