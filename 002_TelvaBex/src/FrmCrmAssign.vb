@@ -108,7 +108,7 @@ Public Class FrmCrmAssign
         SafeRun(Sub()
                     Using picker As New FrmCrmPickParty()
                         If picker.ShowDialog(Me) <> DialogResult.OK OrElse picker.SelectedPartyId <= 0 Then Return
-                        Dim partyId As Long = VelratoCrmCustomerFileData.EnsureCrmParty(service, picker.SelectedPartyId)
+                        Dim partyId As Long = SilaCrmCustomerFileData.EnsureCrmParty(service, picker.SelectedPartyId)
                         ' Duplicates are checked against the id that EnsureCrmParty returns, not
                         ' the one the picker returned.
                         If Not parties.AsEnumerable().Any(Function(r) CLng(r("ID")) = partyId) Then

@@ -78,7 +78,7 @@ Partial Public Class FrmFatora
                 ' When SidePanelFoldWriter is set, it receives the choice instead of the database
                 ' write.
                 If SidePanelFoldWriter Is Nothing Then
-                    SilaInvoiceSidePanelPreferences.WriteFold(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(TelvaBexModule.User, Nothing)), CLng(DocumentType_Sheet), ctx, folded)
+                    VelratoInvoiceSidePanelPreferences.WriteFold(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(TelvaBexModule.User, Nothing)), CLng(DocumentType_Sheet), ctx, folded)
                 Else
                     SidePanelFoldWriter.Invoke(ctx, folded)
                 End If

@@ -193,8 +193,8 @@ Partial Public Class FrmFatora
                         }
                         ' ContinueWith is given no scheduler, so ApplyPaymentPreference runs
                         ' on a pool thread. It receives UiOwner for any access to controls.
-                        Task.Run(New Func(Of SilaInvoicePaymentPreference)(AddressOf bg.ResolvePaymentPreference)) _
-                            .ContinueWith(New Action(Of Task(Of SilaInvoicePaymentPreference))(AddressOf bg.ApplyPaymentPreference))
+                        Task.Run(New Func(Of VelratoInvoicePaymentPreference)(AddressOf bg.ResolvePaymentPreference)) _
+                            .ContinueWith(New Action(Of Task(Of VelratoInvoicePaymentPreference))(AddressOf bg.ApplyPaymentPreference))
                     End If
                 End If
 

@@ -32,7 +32,7 @@ Partial Public Class FrmFatora
                 Try
                     ' The path returned by ExportInvoice replaces the chosen one and is the one
                     ' reported.
-                    path = SilaDocumentExchange.ExportInvoice(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(FatoraID.Text, Nothing)), CLng(OBJ.ToDec(DocumentType_Sheet, Nothing)), path)
+                    path = VelratoDocumentExchange.ExportInvoice(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(FatoraID.Text, Nothing)), CLng(OBJ.ToDec(DocumentType_Sheet, Nothing)), path)
                     SetUserHistory(0, 0, "تصدير إلى سيلا", "تصدير [ " & LblTitel.Text & " " & (If(DocumentNo.Text.Trim <> "", DocumentNo.Text.Trim, FatoraID.Text.Trim)) & " ] إلى ملف إكسل عند الساعة: " & Now)
                     ReportSilaExport(path, TryCast(sender, IWin32Window))
                 Catch ex As InvalidOperationException
@@ -309,11 +309,11 @@ Partial Public Class FrmFatora
         ''' Finally even when work throws.
         ''' </summary>
         Public Function Run(Of T)(work As Func(Of T)) As T
-            SilaValuationProgress.Current = Me
+            VelratoValuationProgress.Current = Me
             Try
                 Return work()
             Finally
-                SilaValuationProgress.Current = Nothing
+                VelratoValuationProgress.Current = Nothing
             End Try
         End Function
 

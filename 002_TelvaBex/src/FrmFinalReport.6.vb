@@ -63,7 +63,7 @@ Partial Public Class FrmFinalReport
                                                                ' The stock refresh must run before Load so the
                                                                ' statements use the updated valuation.
                                                                PrepareFinalAccountBalances(db, RefreshBalances = DialogResult.Yes)
-                                                               Return SilaFinalAccountsService.Load(New SilaFinalAccountsScope(
+                                                               Return VelratoFinalAccountsService.Load(New SilaFinalAccountsScope(
                                                                        db.SQLconn.ConnectionString,
                                                                        f_fromdate,
                                                                        f_ToDate,

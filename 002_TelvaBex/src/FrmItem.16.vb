@@ -93,7 +93,7 @@ Partial Public Class FrmItem
             ' The dimension line is used only when ShowAlbaad is on, the dimension group is
             ' visible and the length is above zero. Otherwise the label shows the selling price.
             If ProgDr("ShowAlbaad") = 1 AndAlso GroupControlCysarex.Visible AndAlso OBJ.ToDec(Altol.Text) > 0 Then
-                f.TempText2 = OBJ.ToDec(Altol.Text, "0.00") & " × " & OBJ.ToDec(Alard.Text, "0.00") & " = " & OBJ.ToDec(SilaSlabAreaLogic.Area(OBJ.ToDec(Altol.Text), OBJ.ToDec(Alard.Text)), "0.00")
+                f.TempText2 = OBJ.ToDec(Altol.Text, "0.00") & " × " & OBJ.ToDec(Alard.Text, "0.00") & " = " & OBJ.ToDec(VelratoSlabAreaLogic.Area(OBJ.ToDec(Altol.Text), OBJ.ToDec(Alard.Text)), "0.00")
             Else
                 f.TempText2 = "سعر البيع: " & ItemSar.Text
             End If

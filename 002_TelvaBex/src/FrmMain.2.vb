@@ -76,7 +76,7 @@ Partial Public Class FrmMain
     End Sub
     Private Sub OfflineWorkAttach()
         Try
-            VelratoOfflineShell.Attach(New SilaOfflineHost With {
+            VelratoOfflineShell.Attach(New VelratoOfflineHost With {
                 .Owner = Me,
                 .IsConnected = Function() _connectionHealthFailures = 0
                 })
@@ -292,7 +292,7 @@ Partial Public Class FrmMain
                 End If
             Next
             If why Is Nothing AndAlso SilaBranchFallback.SaveInProgress() Then why = "saving"
-            If why Is Nothing AndAlso SilaIdleLogout.IdleMilliseconds() < 3000 Then why = "typing"
+            If why Is Nothing AndAlso VelratoIdleLogout.IdleMilliseconds() < 3000 Then why = "typing"
         End If
         ' Invariant culture keeps the trace timestamp format the same on any locale.
         Trace.WriteLine(Date.UtcNow.ToString("HH:mm:ss.fff", System.Globalization.CultureInfo.InvariantCulture) &

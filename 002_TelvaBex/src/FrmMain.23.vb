@@ -15,7 +15,7 @@ Partial Public Class FrmMain
         ' this sign-out a second time while the box is still up.
         LogoutTimer.Enabled = False
         IdleLogoutTimer.Enabled = False
-        VelratoUserSingleSession.Forget()
+        SilaUserSingleSession.Forget()
         ' A failure to show the notice is swallowed, so the history entry and the return to login
         ' still happen.
         Try

@@ -64,8 +64,8 @@ Partial Public Class FrmMain
             cacheKeyAtPoll = VelratoSessionContext.Current.CacheKey
             userAtPoll = OBJ.ToDec(User, Nothing)
             forceSettingsOnly = VelratoCloudRuntime.IsOnline
-            lockedSessionId = VelratoUserSingleSession.CurrentSessionId
-            watchingLocked = VelratoUserSingleSession.IsWatching(userAtPoll)
+            lockedSessionId = SilaUserSingleSession.CurrentSessionId
+            watchingLocked = SilaUserSingleSession.IsWatching(userAtPoll)
             If forceSettingsOnly Then
                 ' Only the online query can be cancelled. It is reached through
                 ' _sessionPollCancellation, and the other two queries pass no token.
@@ -113,9 +113,9 @@ Partial Public Class FrmMain
             If watchingLocked AndAlso
                userAtPoll <> 0 AndAlso
                data.Columns.Contains("ActiveSessionID") AndAlso
-               lockedSessionId = VelratoUserSingleSession.CurrentSessionId AndAlso
-               VelratoUserSingleSession.IsReplaced(data.Rows(0)("ActiveSessionID"), lockedSessionId) Then
-                HandleSingleSessionReplaced(VelratoUserSingleSession.DescribePlace(data.Rows(0)("ActiveSource"), data.Rows(0)("ActiveComputer")))
+               lockedSessionId = SilaUserSingleSession.CurrentSessionId AndAlso
+               SilaUserSingleSession.IsReplaced(data.Rows(0)("ActiveSessionID"), lockedSessionId) Then
+                HandleSingleSessionReplaced(SilaUserSingleSession.DescribePlace(data.Rows(0)("ActiveSource"), data.Rows(0)("ActiveComputer")))
                 Exit Sub
             End If
             ' When not online, a missing settings row ends the round before EndSession is looked

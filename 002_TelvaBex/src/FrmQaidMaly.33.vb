@@ -32,7 +32,7 @@ Partial Public Class FrmQaidMaly
         Try
             ' The path returned by ExportJournal replaces the chosen one, so the history entry and
             ' the report use the file that was actually written.
-            target = SilaDocumentExchange.ExportJournal(OBJ.SQLconn.ConnectionString,
+            target = VelratoDocumentExchange.ExportJournal(OBJ.SQLconn.ConnectionString,
                                    CLng(OBJ.ToDec(QaidID.Text, Nothing)),
                                    target)
             SetUserHistory(0, 0, "تصدير إلى سيلا", "تصدير [ قيد " &

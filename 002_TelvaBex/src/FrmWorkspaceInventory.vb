@@ -833,7 +833,7 @@ Public Class FrmWorkspaceInventory
         ' When automatic loading is switched off or the coordinator is not healthy, the dashboard
         ' gets an on-demand prompt instead of a scheduled load.
         If Not VelratoWorkspacePerformanceOptions.AutoLoadAnalytics OrElse
-           VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceOperationHealthState.Active Then
+           VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceAutoLoadHealthState.Healthy Then
             If dashboard IsNot Nothing Then
                 dashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
             End If
@@ -907,7 +907,7 @@ Public Class FrmWorkspaceInventory
         Interlocked.Increment(_refreshVersion)
         _autoReveal.Abandon()
         If dashboard IsNot Nothing AndAlso
-           VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceOperationHealthState.Active Then
+           VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceAutoLoadHealthState.Healthy Then
             dashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
         End If
         CancelAndDispose(_snapshotCancellation)
@@ -1400,7 +1400,7 @@ Public Class FrmWorkspaceInventory
         Dim version As Integer = _snapshotVersion
         BeginLoading()
         Try
-            Dim snapshot As VelratoInventoryWorkspaceSnapshot = Await VelratoWorkspaceAnalyticsExecutionGate.RunAsync(Of VelratoInventoryWorkspaceSnapshot)(
+            Dim snapshot As VelratoInventoryWorkspaceSnapshot = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(Of VelratoInventoryWorkspaceSnapshot)(
                 SchedulerModuleKey,
                 Function(gateToken) SilaInventoryWorkspaceDataService.LoadSnapshotAsync(context, gateToken),
                 loadToken,
@@ -1450,7 +1450,7 @@ Public Class FrmWorkspaceInventory
         Dim version As Integer = _movementVersion
         BeginLoading()
         Try
-            Dim page As VelratoWorkspaceMovementPage = Await VelratoWorkspaceAnalyticsExecutionGate.RunAsync(Of VelratoWorkspaceMovementPage)(
+            Dim page As VelratoWorkspaceMovementPage = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(Of VelratoWorkspaceMovementPage)(
                 SchedulerModuleKey,
                 Function(gateToken) SilaInventoryWorkspaceDataService.LoadMovementPageAsync(context, gateToken),
                 loadToken,
@@ -1520,7 +1520,7 @@ Public Class FrmWorkspaceInventory
         If _closing OrElse IsDisposed OrElse Disposing OrElse Not _workspaceReady OrElse myWork Is Nothing OrElse
            _lifetimeCancellation Is Nothing OrElse _lifetimeCancellation.IsCancellationRequested Then Return
         Await MyWorkLoads.LoadAsync(_lifetimeCancellation.Token,
-                                    Function(token) VelratoWorkspaceMyWorkDataService.LoadInvoiceMyWorkAsync(SheetMovementTypes, False, False, token, Nothing),
+                                    Function(token) SilaWorkspaceMyWorkDataService.LoadInvoiceMyWorkAsync(SheetMovementTypes, False, False, token, Nothing),
                                     Nothing)
 
     End Sub

@@ -15,7 +15,7 @@ Partial Public Class FrmWorkspaceSales
             .RequestVersion = requestVersion
         }
 
-        Dim documentTypes = SilaWorkspaceDocumentModuleOwnershipPolicy.NormalizeOwnedDocumentTypes(InvoiceProfile)
+        Dim documentTypes = VelratoWorkspaceDocumentModuleOwnershipPolicy.NormalizeOwnedDocumentTypes(InvoiceProfile)
         ' Only as many types as there are pages are projected. Extra document types get no page,
         ' and extra pages are hidden in ApplyDocumentRibbonProjection.
         For index = 0 To Math.Min(GetDocumentPages().Length, documentTypes.Length) - 1
@@ -23,7 +23,7 @@ Partial Public Class FrmWorkspaceSales
             Dim workspaceCommand = GetWorkspaceCommand(documentType)
             Dim catalogCommand = GetCatalogDocumentCommand(documentType)
 
-            Dim projection = New SilaWorkspaceDocumentPageProjection() With {
+            Dim projection = New VelratoWorkspaceDocumentPageProjection() With {
                 .DocumentType = documentType,
                 .Command = workspaceCommand
             }
@@ -36,7 +36,7 @@ Partial Public Class FrmWorkspaceSales
             Dim canUseFallback = workspaceCommand IsNot Nothing AndAlso workspaceCommand.CanUseAsStandaloneCommand
             If SilaWorkspaceDocumentSourceProjectionPolicy.CanProjectDocumentSource(isVisibleCommand, canUseFallback, dataRows.Length) Then
                 For Each row In dataRows
-                    projection.Sheets.Add(New SilaWorkspaceDocumentSheetProjection() With {
+                    projection.Sheets.Add(New VelratoWorkspaceDocumentSheetProjection() With {
                         .SheetID = Convert.ToInt32(row("SheetID"), CultureInfo.InvariantCulture),
                         .SheetName = Convert.ToString(row("SheetName"), CultureInfo.InvariantCulture).Trim()
                     })

@@ -112,7 +112,7 @@ Partial Public Class FrmWorkspaceSales
 
         ' Document types are normalized before the dashboard provider and the ribbon projection
         ' read them, so both see the same list.
-        InvoiceProfile.DocumentTypes = SilaWorkspaceDocumentModuleOwnershipPolicy.
+        InvoiceProfile.DocumentTypes = VelratoWorkspaceDocumentModuleOwnershipPolicy.
             NormalizeOwnedDocumentTypes(InvoiceProfile)
         _dashboardProvider = New SilaInvoiceWorkspaceDashboardProvider(InvoiceProfile)
         ApplyWorkspaceAuthorization()

@@ -342,7 +342,7 @@ Friend NotInheritable Class SilaReportStudioYears
             .FreeQuerySql = base.FreeQuerySql,
             .FreeQueryPurpose = base.FreeQueryPurpose,
             .Params = If(base.Params Is Nothing, New JObject, CType(base.Params.DeepClone(), JObject)),
-            .Period = If(base.Period Is Nothing, Nothing, New SilaReportPeriod With {
+            .Period = If(base.Period Is Nothing, Nothing, New VelratoReportPeriod With {
                 .Preset = base.Period.Preset,
                 .FromKey = base.Period.FromKey,
                 .ToKey = base.Period.ToKey

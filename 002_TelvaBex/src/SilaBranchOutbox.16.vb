@@ -50,7 +50,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
         End Sub
 
         Friend Function ansn(ByVal c As SqlClient.SqlConnection, ByVal t As SqlClient.SqlTransaction) As VelratoOrderPricingResult
-            Return SilaOrderPricingService.PriceOrder(c, t, ansj, ansk, ansl, ansm, Nothing)
+            Return VelratoOrderPricingService.PriceOrder(c, t, ansj, ansk, ansl, ansm, Nothing)
         End Function
     End Class
 
@@ -383,7 +383,7 @@ Public NotInheritable Class SilaBranchOutboxHost
                 VelratoBranchMachineStore.NoteMirrorHealth(storeKey, mirrorFailures)
                 SilaBranchReconcile.NoteMirrorTargetIfDue(connection)
                 VelratoBranchOutboxUpload.AutoUploadIfDue(connection)
-                SilaBranchMigration.PassIfDue(connection)
+                VelratoBranchMigration.PassIfDue(connection)
             Catch ex As Exception
                 Trace.WriteLine("Branch outbox pass: " & ex.GetType().Name & ": " & ex.Message)
             Finally

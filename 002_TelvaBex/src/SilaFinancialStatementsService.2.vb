@@ -161,10 +161,10 @@ VALUES (@JournalLineID,@MovementCode,@MovementNote,@UserID,CAST(GETDATE() AS dat
         ' Cash flow details are rebuilt by the cash flow builder, but only when the source is the
         ' current database. Any other source goes through the account mapping path below.
         If String.Equals(statementCode, "CASHFLOW", StringComparison.OrdinalIgnoreCase) AndAlso SameDatabase(sourceConnection, CurrentConnectionString()) Then
-            Dim cashFlow As SilaCashFlowBuildResult = If(
+            Dim cashFlow As VelratoCashFlowBuildResult = If(
                 scope IsNot Nothing AndAlso scope.IsBranchScoped,
-                SilaCashFlowService.Build(request.FromDate, request.ToDate, sourceConnection, scope),
-                SilaCashFlowService.Build(request.FromDate, request.ToDate))
+                VelratoCashFlowService.Build(request.FromDate, request.ToDate, sourceConnection, scope),
+                VelratoCashFlowService.Build(request.FromDate, request.ToDate))
             Return cashFlow.GetDetails(lineKey)
         End If
 

@@ -89,7 +89,7 @@ Partial Public NotInheritable Class SilaFinancialStatementsService
             Dim resolved As New Dictionary(Of Long, ResolvedMap)()
             Dim figures As Dictionary(Of Long, AccountFigures) = LoadAccountFigures(connectionString, currentRequest, accounts.Keys, scope)
             Dim lineDefinitions As Dictionary(Of String, LineDefinition) = LoadLineDefinitions(mappingConnectionString, currentRequest.Profile)
-            Dim finalAccountsReference As SilaLegacyFinalAccountsReference = SilaFinancialStatementsInternalTestService.BuildReference(currentRequest, connectionString, scope)
+            Dim finalAccountsReference As SilaLegacyFinalAccountsReference = VelratoFinancialStatementsInternalTestService.BuildReference(currentRequest, connectionString, scope)
 
             ValidateExternalAccountLinks(result, connectionString, mappingConnectionString, accounts, figures)
 
@@ -103,7 +103,7 @@ Partial Public NotInheritable Class SilaFinancialStatementsService
             BuildEquity(result, currentRequest, connectionString, accounts, maps, resolved, figures, performanceTotals, positionTotals, scope)
             BuildCashFlows(result, currentRequest, connectionString, mappingConnectionString, positionTotals, allowSchemaSetup, scope)
             BuildNotes(result, currentRequest, mappingConnectionString, accounts, maps, resolved, figures, allowSchemaSetup)
-            SilaFinancialStatementsInternalTestService.RunAndAppendDiagnostics(result, currentRequest, connectionString, mappingConnectionString, finalAccountsReference, scope)
+            VelratoFinancialStatementsInternalTestService.RunAndAppendDiagnostics(result, currentRequest, connectionString, mappingConnectionString, finalAccountsReference, scope)
             If importedComparative Is Nothing Then
                 ValidateComparisonAvailability(result, currentRequest, connectionString, scope)
             Else

@@ -205,7 +205,7 @@ Friend NotInheritable Class SilaQaidLinesImportProfile
                                     context As VelratoImportHostContext,
                                     parentProblems As Dictionary(Of Long, String)) As VelratoImportAccountProposal
         Dim accountField = If(row.HasValue("Account"), "Account", "AccountName")
-        Dim scope As SilaImportAccountInfo = Nothing
+        Dim scope As VelratoImportAccountInfo = Nothing
         If row.HasValue("ParentAccount") Then
             ' The parent column is resolved by its text alone, with no scope.
             Dim parent = lookup.Resolve(row.GetText("ParentAccount"), "", 0L)

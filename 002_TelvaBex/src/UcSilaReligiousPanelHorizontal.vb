@@ -256,7 +256,7 @@ Partial Public Class UcSilaReligiousPanelHorizontal
 
         For Each occasion In If(occasions, Linq.Enumerable.Empty(Of SilaReligiousOccasion)())
             If occasion Is Nothing OrElse String.IsNullOrWhiteSpace(occasion.CaptionAr) OrElse IsRedundantWeekdayOccasion(occasion) Then Continue For
-            Dim noticeText = occasion.CaptionAr & If(occasion.Status = SilaReligiousSourceStatus.Expected, " — متوقع، بانتظار الإعلان الرسمي", String.Empty)
+            Dim noticeText = occasion.CaptionAr & If(occasion.Status = SilaReligiousHijriStatus.Expected, " — متوقع، بانتظار الإعلان الرسمي", String.Empty)
             notices.Add(New KeyValuePair(Of Integer, String)(occasion.Priority, noticeText))
         Next
 
@@ -662,14 +662,14 @@ Partial Public Class UcSilaReligiousPanelHorizontal
     Private Sub OpenLibrary(sender As Object, e As EventArgs) Handles lblNextPrayer.Click, btnLibrary.Click
         If _runtime Is Nothing Then Return
         ' The dialog is modal and is disposed when it closes.
-        Using panel As New FrmSilaReligiousLibrary(_runtime, _canManageCompanySettings, False, _compactPresentation OrElse sender Is lblNextPrayer)
+        Using panel As New FrmVelratoReligiousLibrary(_runtime, _canManageCompanySettings, False, _compactPresentation OrElse sender Is lblNextPrayer)
             panel.ShowDialog(FindForm())
         End Using
     End Sub
 
     Private Sub OpenSettings(sender As Object, e As EventArgs) Handles btnSettings.Click
         If _runtime Is Nothing Then Return
-        Using panel As New FrmSilaReligiousLibrary(_runtime, _canManageCompanySettings, True, False)
+        Using panel As New FrmVelratoReligiousLibrary(_runtime, _canManageCompanySettings, True, False)
             panel.ShowDialog(FindForm())
         End Using
     End Sub

@@ -274,7 +274,7 @@ Partial Public Class UcSilaWorkspaceHome
 
         If e Is Nothing OrElse e.Item Is Nothing Then Return
 
-        Dim utility As SilaWorkspaceHomeUtilityDefinition = TryCast(tileViewAdministration.GetRow(e.Item.RowHandle), SilaWorkspaceHomeUtilityDefinition)
+        Dim utility As VelratoWorkspaceHomeUtilityDefinition = TryCast(tileViewAdministration.GetRow(e.Item.RowHandle), VelratoWorkspaceHomeUtilityDefinition)
         ' Tiles for utilities the user is not allowed to use raise nothing.
         If utility IsNot Nothing AndAlso utility.Allowed Then RaiseEvent UtilityRequested(utility.Kind)
 

@@ -75,7 +75,7 @@ Public NotInheritable Class VelratoAgentCompanyContext
         If SilaAgentCoreTools.SafeBool(Function() VelratoProjectSettings.IsEnabled()) Then mods.Add("المشاريع")
         If SilaAgentCoreTools.SafeBool(Function() VelratoBranchSettings.IsEnabled()) Then mods.Add("الفروع")
         If SilaAgentCoreTools.SafeBool(Function() SilaSubLedgerSettings.IsEnabled()) Then mods.Add("الحسابات التحليلية")
-        If SilaAgentCoreTools.SafeBool(Function() VelratoCostCenterSettings.IsEnabled()) Then mods.Add("مراكز التكلفة")
+        If SilaAgentCoreTools.SafeBool(Function() SilaCostCenterSettings.IsEnabled()) Then mods.Add("مراكز التكلفة")
         If SilaAgentCoreTools.SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("Shifts")) Then mods.Add("الورديات")
         If SilaAgentCoreTools.SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("Payroll")) Then mods.Add("المرتبات")
         If SilaAgentCoreTools.SafeBool(Function() VelratoModuleAccessService.ScopeAvailable("FixedAssets")) Then mods.Add("الأصول الثابتة")

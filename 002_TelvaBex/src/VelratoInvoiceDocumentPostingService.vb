@@ -185,7 +185,7 @@ Partial Public NotInheritable Class VelratoInvoiceDocumentPostingService
         AssertReviewDraftSaved(con, tx, header, request)
         ' The actor is read before recording, so the verification below checks the same user.
         Dim actor As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
-        Dim source As VelratoManufacturingReviewSource = VelratoManufacturingReviewService.RecordWithin(con, tx, request.FatoraID, request.SheetID, preview, request.ReviewRecipientUserNo)
+        Dim source As SilaManufacturingReviewSource = SilaManufacturingReviewService.RecordWithin(con, tx, request.FatoraID, request.SheetID, preview, request.ReviewRecipientUserNo)
         Dim result As VelratoInvoicePostingResult = New VelratoInvoicePostingResult() With {
             .NeedsReview = True,
             .BecameDraft = True,
@@ -199,7 +199,7 @@ Partial Public NotInheritable Class VelratoInvoiceDocumentPostingService
         If beforeCommit IsNot Nothing Then beforeCommit()
         AssertSnapshot(con, tx, request.FatoraID, request.SheetID, 14, request.ExpectedDocumentSnapshot)
         VelratoInventoryValuationReplayService.ValidatePreview(con, tx, request.FatoraID, request.SheetID, request.RevaluationPreviewToken)
-        VelratoManufacturingReviewService.VerifyRecordedWithin(con, tx, source, actor)
+        SilaManufacturingReviewService.VerifyRecordedWithin(con, tx, source, actor)
         Return result
     End Function
 

@@ -151,7 +151,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             If ArrivedWithTotalsDiffer(connectionString, requestId) Then Return
             ' So does a marble movement whose review recorded findings.
             If payload("marble") IsNot Nothing AndAlso ArrivedWithMarbleReview(connectionString, requestId) Then Return
-            Dim outcomeApproved As VelratoWebBatchApproveResult
+            Dim outcomeApproved As SilaWebRequests.SilaWebBatchApproveResult
             ' Ordered kinds are checked on their own connection before approval, and a blocked one
             ' is kept waiting under DesktopApproveOrderCode.
             If DesktopApproveOrderedKind(kind) Then
