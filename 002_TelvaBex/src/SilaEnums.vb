@@ -35,6 +35,8 @@ Public Enum SilaDeskMode
 	CurrencySale = 27     ' بيع عملة
 	Transfer = 28         ' تحويل بنكي - تنزيل عميل
 	ItemStocktake = 29     ' جرد صنف مخزوني
+	Customer
+	Supplier
 End Enum
 
 ''' <summary>
@@ -43,6 +45,7 @@ End Enum
 Public Enum SilaConnectionMode
 	Local = 0
 	Online = 1
+	Cloud
 End Enum
 
 ''' <summary>
@@ -60,6 +63,10 @@ Public Enum SilaMainShellDisplayState
 	PreLogin = 0
 	Classic = 1
 	Workspace = 2
+	None
+	Uninitialized
+	Loading
+	Hidden
 End Enum
 
 ''' <summary>
@@ -91,11 +98,16 @@ End Enum
 Public Enum MedicalSaveIntent
 	SaveOnly = 0
 	SaveAndComplete = 1
+	Draft
+	SaveDraft
+	CompleteVisit
 End Enum
 
 Public Enum SilaArchiveStorageKind
 	Document = 0
 	General = 1
+	Source
+	ServiceRecord
 End Enum
 
 ''' <summary>
@@ -238,6 +250,7 @@ Public Enum SilaBranchProbeResult
 	Reachable   ' الفرع متاح
 	Denied      ' الفرع يرفض
 	Unreachable ' الفرع غير متاح
+	Online
 End Enum
 ''' <summary>
 ''' عملية التحديث اللي نفذها العميل مع الفرع
@@ -278,6 +291,9 @@ Public Enum SilaBranchSeedCode
 	NameTaken = 14
 	RegistryMismatch = 15
 	NoDiskSpace = 16
+	Missing
+	Ahead
+	Incompatible
 End Enum
 
 
@@ -302,6 +318,7 @@ Public Enum SilaDeskOpenStatus
 	Ok
 	NoSnapshot
 	StoreUnavailable
+	Ready
 End Enum
 
 ''' <summary>
@@ -347,6 +364,7 @@ Public Enum LicenseKind
 	''' <summary>
 	''' Starts at 1, so 0 is not a license kind.
 	''' </summary>
+	Unknown = 0
 	Perpetual = 1
 	Trial = 2
 	Subscription = 3
@@ -360,6 +378,8 @@ Public Enum LicenseDecisionReason
 	ClockRollbackDetected = 4
 	MissingExpiration = 5
 	UnsupportedLicenseKind = 6
+	Valid
+	NotLicensed
 End Enum
 
 Public Enum SilaLicenseRoute
@@ -367,6 +387,7 @@ Public Enum SilaLicenseRoute
 	Unknown = 1
 	Legacy = 2
 	Grouped = 3  ' مسار الترخيص المجمع
+	None
 End Enum
 
 ''' <summary>
@@ -378,6 +399,8 @@ Public Enum SilaGroupedOperation
 	DeviceLease = 2       'حجز جهاز
 	ResourceLease = 3     'حجز مورد محلي
 	StopDevice = 4
+	Discovery
+	ResolveDevice
 End Enum
 
 
@@ -393,6 +416,7 @@ Public Enum SilaGroupedOutcome
 	TransportUnavailable = 5 ' انقطاع الاتصال
 	ServerRejected = 6
 	InvalidResponse = 7
+	Standalone
 End Enum
 
 ''' <summary>
@@ -404,6 +428,7 @@ Public Enum SilaGroupedDenialScope
 	Device = 2   ' جهاز
 	Business = 3   ' فرع
 	Resource = 4   ' مورد محلي
+	Feature
 End Enum
 
 ''' <summary>حالة ربط الشركة المحلية بالإتفاقية المجموعة.</summary>
@@ -421,6 +446,7 @@ Public Enum SilaGroupedSavedBindingStatus
 	MissingBinding = 1
 	AmbiguousBinding = 2 ' لبس في الربط
 	StateUnavailable = 3 'بيانات غير جاهزة
+	Selected
 End Enum
 
 Public Enum SilaLicenseAuthorityKind
@@ -431,6 +457,9 @@ Public Enum SilaLicenseAuthorityKind
 	AuthoritativeStop = 1 ' (إيقاف الترخيص)
 	Inconclusive = 2      ' نتيجة غير حاسمة
 	Unavailable = 3
+	Authoritative
+	Cloud
+	ServerDenied
 End Enum
 ''' <summary>
 ''' لكل نوع من الإيقاف مسار خاص في العميل
@@ -457,6 +486,11 @@ Public Enum SilaLicenseRefreshStatus
 	Unchanged = 4              ' ترخيص قديم لسه مقبول
 	[Error] = 5
 	Inconclusive = 6           ' نتيجه غير متسقة
+	Refreshed
+	Updated
+	Healthy
+	Revoked
+	Denied
 End Enum
 
 
@@ -466,6 +500,7 @@ End Enum
 Public Enum SilaItemJardMemoPrintMode
 	Memo
 	CountSheet
+	Standard
 End Enum
 
 ''' <summary>
@@ -579,6 +614,8 @@ Public Enum SilaLocalEngineInstallCode
 	Cancelled
 	Failed
 	InstalledNotReady
+	SizeMissing
+	SizeExceeded
 End Enum
 
 Friend Enum LocalEngineDownloadStatus
@@ -589,6 +626,7 @@ Friend Enum LocalEngineDownloadStatus
 	HttpError = 4
 	Interrupted = 5
 	Cancelled = 6
+	Saved
 End Enum
 
 Public Enum SilaLocalLicenseInitializationStatus
@@ -600,12 +638,21 @@ Public Enum SilaLocalLicenseInitializationStatus
 	DeviceMismatch
 	DeviceVerificationRequired
 	DeviceUnavailable
+	Initialized
+	Activated
+	NotActivated
+	Denied
+	ActivationReset
+	LocalDataUnreadable
+	OnlineCheckRequired
 End Enum
 Public Enum SilaDeviceBindingStatus
 	Matched = 0
 	Mismatch
 	Unavailable
 	VerificationRequired
+	Mixed
+	MissingDevice
 End Enum
 
 
@@ -613,6 +660,9 @@ Public Enum SilaCompanyStartupIdentityStatus
 	LegacySchemaAbsent
 	LegacyIdentityUnassigned
 	EstablishedIdentity
+	CompanyIdentityAvailable
+	LegacyBinding
+	NoBusinessWrites
 End Enum
 
 
@@ -683,6 +733,7 @@ End Enum
 Public Enum LabLabelPrintMode
 	Preview
 	Direct
+	SilentPrintDialog
 End Enum
 Public Enum SilaImportNewValueKind
 	''' <summary>
@@ -705,6 +756,7 @@ Public Enum SilaImportRowStatus As Integer
 	Skipped = 4
 	Saved = 5
 	Failed = 6
+	Created
 End Enum
 
 ''' <summary>
@@ -732,6 +784,7 @@ End Enum
 Public Enum SilaManufacturingDemandMode
 NetSelectedSales = 0
 StockShortage = 1
+TillDate
 End Enum
 
 Public Enum SilaManufacturingReviewReason
@@ -748,18 +801,27 @@ DayNumber
 Legacy
 Text
 RequestTube
+Insufficient
 End Enum
 Friend Enum LabGuidanceKind
 Normal
 Success
 Warning
 Danger
+Info
+Information
+Neutral
+Error
+Failure
+Published
+Sample
 End Enum
 
 Public Enum SilaFinancialReadState
 Complete
 Unavailable
 Denied
+Success
 End Enum
 
 Public Enum SilaAccountCardsAnalysisDimension
@@ -835,12 +897,15 @@ ActiveInitialized = 5
 Verified = 6
 Completed = 7
 Failed = 8
+FailedSafeToRetry
 End Enum
 
 Public Enum SilaFiscalYearClosingStepKind
 Passed = 0
 Accounting = 1
 HardBlocker = 2
+Warning
+Error
 End Enum
 
 Public Enum SilaFiscalYearClosingActionInputKind
@@ -856,6 +921,12 @@ ServicesInvoice = 1
 OperationTicket = 2
 InternalWorkerPay = 3
 SketchWorkOrder = 4
+Commercial
+Detailed
+Customer
+Internal
+WithPrice
+NoPrice
 End Enum
 
 Public Enum SilaMarbleCatalogOutcome
@@ -868,6 +939,9 @@ End Enum
 Public Enum SilaMarbleRateKind
 Value = 0
 Percent = 1
+Amount
+PerUnit
+FromInvoice
 End Enum
 
 Public Enum SilaMarbleSketchTool
@@ -897,12 +971,14 @@ LengthOne = 1
 LengthTwo = 2
 WidthOne = 4
 WidthTwo = 8
+AllEdges = LengthOne Or LengthTwo Or WidthOne Or WidthTwo
 End Enum
 Public Enum SilaItemMasterMigrationStatus
 Pending = 0
 Migrated = 1
 Skipped = 2
 Failed = 3
+Success
 End Enum
 
 Public Enum SilaItemMasterMigrationStartupStatus
@@ -911,6 +987,8 @@ AlreadyApplied = 1
 DeferredForSessions = 2
 Failed = 3
 DeferredPackageValidation = 4
+Updated
+Migrated
 End Enum
 
 Public Enum SilaItemIdentifierResolutionStatus
@@ -948,6 +1026,9 @@ Public Enum SilaInvoiceExpenseAllocationMode
 ByValue = 0
 ByBaseQuantity = 1
 ByPercentage = 2
+ByPrice
+ByCurrentUnit
+Relative
 End Enum
 
 ''' <summary>
@@ -970,6 +1051,8 @@ Prepared = 1
 Approved = 2
 Superseded = 3
 Imported = 4
+Draft
+Revised
 End Enum
 Friend Enum SilaFinalAccountsSide 
 Debit = 0

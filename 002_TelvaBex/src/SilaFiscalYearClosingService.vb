@@ -183,7 +183,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
             message = analysis.Message
             Return False
         End If
-        If request Is Nothing OrElse request.OpeningMode = SilaFiscalYearOpeningMode.None Then
+        If request Is Nothing OrElse request.OpeningMode = SilaFiscalYearOpeningMode.Unspecified Then
             message = "حدد أسلوب إثبات الأرصدة الافتتاحية قبل التنفيذ."
             Return False
         End If
