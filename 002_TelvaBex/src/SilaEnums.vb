@@ -811,7 +811,7 @@ Danger
 Info
 Information
 Neutral
-Error
+[Error]
 Failure
 Published
 Sample
@@ -905,7 +905,7 @@ Passed = 0
 Accounting = 1
 HardBlocker = 2
 Warning
-Error
+[Error]
 End Enum
 
 Public Enum SilaFiscalYearClosingActionInputKind
