@@ -111,6 +111,10 @@ Public NotInheritable Class VelratoCanonicalTerms
         Return clean.Replace("٠", "0").Replace("١", "1").Replace("٢", "2").Replace("٣", "3").Replace("٤", "4").Replace("٥", "5").Replace("٦", "6").Replace("٧", "7").Replace("٨", "8").Replace("٩", "9")
     End Function
 
+    Public Shared Function ContainsAny(ByVal source As String, ByVal ParamArray keywords As String()) As Boolean
+        Return ContainsAny(source, DirectCast(keywords, IEnumerable(Of String)))
+    End Function
+
     Public Shared Function ContainsAny(ByVal source As String, ByVal keywords As IEnumerable(Of String)) As Boolean
         Dim cleanSource As String = NormalizeArabic(source).ToLowerInvariant()
         If cleanSource = "" OrElse keywords Is Nothing Then Return False
