@@ -1494,7 +1494,7 @@ Public NotInheritable Class SilaAiOrchestrator
         Dim cleanType As String = (If(entityType, "")).Trim().ToLowerInvariant()
         Dim cleanDomain As String = (If(plan.Domain, "")).Trim().ToLowerInvariant()
 
-        For Each filter In plan.Filters
+        For Each filter As VelratoPlanFilter In plan.Filters
             If filter Is Nothing Then Continue For
 
             Select Case cleanType
@@ -1733,7 +1733,7 @@ Public NotInheritable Class SilaAiOrchestrator
         If plan Is Nothing OrElse String.IsNullOrWhiteSpace(fieldName) Then Return
         If plan.Filters Is Nothing Then plan.Filters = New List(Of VelratoPlanFilter)()
 
-        For Each filter In plan.Filters
+        For Each filter As VelratoPlanFilter In plan.Filters
             If filter Is Nothing Then Continue For
             If String.Equals(If(filter.Field, ""), fieldName, StringComparison.OrdinalIgnoreCase) Then
                 filter.Operator = If(operatorValue, "=")

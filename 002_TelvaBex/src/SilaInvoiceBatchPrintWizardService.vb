@@ -851,7 +851,7 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
     Private Shared Sub SetOrAddFilter(plan As SilaQueryPlan, fieldName As String, op As String, value As String)
         If plan Is Nothing Then Return
         If plan.Filters Is Nothing Then plan.Filters = New List(Of VelratoPlanFilter)()
-        For Each filter In plan.Filters
+        For Each filter As VelratoPlanFilter In plan.Filters
             If filter IsNot Nothing AndAlso String.Equals(If(filter.Field, ""), fieldName, StringComparison.OrdinalIgnoreCase) Then
                 filter.Operator = If(op, "=")
                 filter.Value = If(value, "")
