@@ -221,7 +221,7 @@ Public NotInheritable Class SilaBranchReportsService
 
             For first = 0 To inter.Count - 1
                 ' Each unordered pair is visited once, and both branches must be allowed.
-                For second = first + 1 To inter.Count - 1
+                For second As Integer = first + 1 To inter.Count - 1
                     Dim branchA = inter(first)
                     Dim branchB = inter(second)
                     Dim branchAId = ToLong(branchA("BranchID"))
@@ -360,7 +360,7 @@ Public NotInheritable Class SilaBranchReportsService
                         "UPDATE t SET BranchID=x.BranchID OUTPUT " & runText & ",5,INSERTED.IDNumber,INSERTED.BranchID " &
                         "INTO dbo.TblBranchMigrationRow(RunID,TableCode,RowKey,BranchID) FROM dbo.TblQaid t " &
                         "JOIN #qaidLine x ON x.IDNumber=t.IDNumber WHERE t.BranchID IS NULL"}
-                    For Each sql In commands
+                    For Each sql As String In commands
                         Execute(connection, dbTransaction, sql)
                     Next
                     ' The count comes from the row log, so only rows actually changed are counted.

@@ -205,7 +205,7 @@ Public NotInheritable Class SilaDateRangeResolver
                                " ",
                                RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
 
-    For Each monthName In ArabicMonthNames.Keys
+    For Each monthName As String In ArabicMonthNames.Keys
       normalized = Regex.Replace(normalized,
                                  "(?:^|\s)(?:(?:شهر|لشهر|للشهر|الشهر)\s+)?" & Regex.Escape(monthName) & "(?:\s*(?:سنة|عام|لعام|لسنة)?\s*(?:19|20)[0-9]{2})?",
                                  " ",
