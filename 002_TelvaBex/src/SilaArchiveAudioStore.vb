@@ -66,7 +66,7 @@ Public NotInheritable Class SilaArchiveAudioStore
     ''' once more just before writing.
     ''' </summary>
     Friend Shared Sub Complete(c As SqlConnection, tx As SqlTransaction, draft As VelratoAudioDraft, id As Long)
-        If draft.SessionGuard IsNot Nothing Then draft.SessionGuard()
+        If draft.SessionGuard IsNot Nothing Then draft.SessionGuard.Invoke()
         ' RevisionID is always Guid.Empty, so each storage kind and file can have only one audio
         ' row.
         Using cmd = VelratoArchiveSql.ArchiveCommand(c, tx, "INSERT dbo.TblArchiveAudio(StorageKind,FileID,RevisionID,RequestID,DocumentID,DocumentType,ServiceID,DurationSeconds,Format,RecordedAt,SaveUser,ContentHash) VALUES(@storage,@file,@revision,@request,@doc,@kind,@service,@duration,N'AAC/M4A 48k mono 96k',@recorded,@user,@hash)", "@storage", draft.Storage, "@file", id, "@revision", Guid.Empty, "@request", draft.RequestID, "@doc", draft.DocumentID, "@kind", draft.DocumentType, "@service", draft.ServiceID, "@duration", draft.Seconds, "@recorded", draft.RecordedAt, "@user", draft.UserID, "@hash", Hash(draft.AudioPath))
@@ -76,7 +76,7 @@ Public NotInheritable Class SilaArchiveAudioStore
     End Sub
 
     Public Shared Function SaveRecording(store As SilaArchiveStore, draft As VelratoAudioDraft, Optional service As MedicalServiceContext = Nothing) As Long
-        If draft.SessionGuard IsNot Nothing Then draft.SessionGuard()
+        If draft.SessionGuard IsNot Nothing Then draft.SessionGuard.Invoke()
         Validate(draft)
         ' A service ID and a service context must both be present or both be absent.
         If (draft.ServiceID <> Guid.Empty) <> (service IsNot Nothing) Then Throw New UnauthorizedAccessException("تسجيل الخدمة يتطلب مسار الخدمة المحمي.")

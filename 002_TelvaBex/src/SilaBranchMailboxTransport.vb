@@ -958,7 +958,7 @@ Public NotInheritable Class SilaBranchMailboxTransport
         If session IsNot Nothing AndAlso session.BeforeRefresh IsNot Nothing Then
             holdTheLockHost = False
             Try
-                holdTheLockHost = session.BeforeRefresh()
+                holdTheLockHost = session.BeforeRefresh.Invoke()
             Catch ex As Exception When TypeOf ex IsNot OutOfMemoryException
                 Trace.TraceWarning("SILA_BRANCH_MAILBOX_CLOSE_FAILED " & ex.GetType().Name)
             End Try
@@ -1043,7 +1043,7 @@ Public NotInheritable Class SilaBranchMailboxTransport
             DeleteQuietly(snapshotFile & ".part")
             If session IsNot Nothing AndAlso session.AfterRefresh IsNot Nothing Then
                 Try
-                    session.AfterRefresh()
+                    session.AfterRefresh.Invoke()
                 Catch ex As Exception When TypeOf ex IsNot OutOfMemoryException
                     Trace.TraceWarning("SILA_BRANCH_MAILBOX_REOPEN_FAILED " & ex.GetType().Name)
                 End Try

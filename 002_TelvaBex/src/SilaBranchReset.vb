@@ -472,7 +472,7 @@ Public NotInheritable Class SilaBranchReset
             ' profile.
             Dim root = IO.Path.Combine(IO.Path.GetPathRoot(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile)), "Users")
             If IO.Directory.Exists(root) Then
-                For Each dir In IO.Directory.GetDirectories(root)
+                For Each dir As String In IO.Directory.GetDirectories(root)
                     users.Add(Environment.MachineName & "\" & IO.Path.GetFileName(dir))
                 Next
             End If

@@ -258,7 +258,7 @@ Friend NotInheritable Class SilaGroupedStateStore
             index.Scopes.Remove(item)
         Next
         ' Iterates a copy because tickets are removed and re-added inside the loop.
-        For Each reset In New List(Of VelratoGroupedResetTicket)(index.Resets)
+        For Each reset As VelratoGroupedResetTicket In New List(Of VelratoGroupedResetTicket)(index.Resets)
             Dim activeScope = index.Find(reset.Request.BusinessId, reset.Request.ActivationCode)
             If activeScope Is Nothing OrElse activeScope.Agreement <> reset.Request.ExpectedAgreementId OrElse activeScope.Seat <> reset.Request.ExpectedDeviceSeatId Then
                 Dim seatScope = index.Scopes.Find(Function(mark) mark.Agreement = reset.Request.ExpectedAgreementId AndAlso mark.Seat = reset.Request.ExpectedDeviceSeatId)
