@@ -167,7 +167,7 @@ Public NotInheritable Class SilaBranchDocPrint
     Public Shared Function OfWorkOrder(fields As IDictionary(Of String, String),
                                        costLines As IEnumerable(Of String)) As String
         Dim sb As New StringBuilder("SILA-WORKORDER-PRINT-V1")
-        For Each carried As SilaWorkOrderCardField In VelratoWorkOrderCardService.CarriedFields
+        For Each carried As VelratoWorkOrderCardField In VelratoWorkOrderCardService.CarriedFields
             Dim v As String = Nothing
             ' A missing field and an empty field digest alike, because both are left out. A
             ' Nothing dictionary gives the header and "--" only.
