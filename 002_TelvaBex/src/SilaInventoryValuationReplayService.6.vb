@@ -90,7 +90,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
                         ' For memo counts, only changes dated before the count date, or on that
                         ' date with IDNumber up to the count movement, moved the book quantity the
                         ' count saw.
-                        stockChanged = downstream.Where(Function(change) DateValue(change.Row("DocumentDate")) < beforeDate OrElse (DateValue(change.Row("DocumentDate")) = beforeDate AndAlso L(change.Row, "IDNumber") <= beforeId)).Sum(Function(change) change.Difference)
+                        stockChanged = downstream.Where(Function(change) DateAndTime.DateValue(change.Row("DocumentDate")) < beforeDate OrElse (DateAndTime.DateValue(change.Row("DocumentDate")) = beforeDate AndAlso L(change.Row, "IDNumber") <= beforeId)).Sum(Function(change) change.Difference)
                         ' The anchor folds in line, revision, date, time ticks and movement, so
                         ' any change to the count evidence changes it.
                         anchor = "memo:" & L(s, "JardSessionLineID").ToString(CultureInfo.InvariantCulture) & ":" & L(s, "CountRevision").ToString(CultureInfo.InvariantCulture) & ":" & beforeDate.ToString("yyyyMMdd", CultureInfo.InvariantCulture) & ":" & time.Ticks.ToString(CultureInfo.InvariantCulture) & ":" & beforeId.ToString(CultureInfo.InvariantCulture)

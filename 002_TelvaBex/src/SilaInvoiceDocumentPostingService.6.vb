@@ -179,7 +179,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
     Private Shared Function EffectiveOperationRevision(request As SilaInvoicePostingRequest, actor As Long) As String
         Dim payload = actor.ToString(Globalization.CultureInfo.InvariantCulture) & ":" & request.FatoraID.ToString(Globalization.CultureInfo.InvariantCulture) & ":" & request.SheetID.ToString(Globalization.CultureInfo.InvariantCulture) & ":" & request.EffectiveCorrectionSheetID.ToString(Globalization.CultureInfo.InvariantCulture) & ":" & request.DocumentWait.ToString(Globalization.CultureInfo.InvariantCulture) & ":" & request.ExpectedDocumentSnapshot & ":" & request.RevaluationPreviewToken
         Using digest = Security.Cryptography.SHA256.Create()
-            Return BitConverter.ToString(digest.ComputeHash(Text.Encoding.UTF8.GetBytes(payload))).Replace("-", "")
+            Return BitConverter.ToString(digest.ComputeHash(System.Text.Encoding.UTF8.GetBytes(payload))).Replace("-", "")
         End Using
     End Function
 

@@ -606,7 +606,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         assertNativeContext()
         ' Every written row is read back by identity and must still hold every value written,
         ' after the refresh steps have run.
-        For Each write In writes
+        For Each write As EffectiveNativeWitness In writes
             Dim persisted = ReadWrittenNativeRow(con, tx, write)
             If persisted.Rows.Count <> 1 Then
                 Throw New DBConcurrencyException(

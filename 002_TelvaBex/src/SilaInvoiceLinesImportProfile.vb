@@ -651,7 +651,7 @@ Public NotInheritable Class SilaInvoiceLinesImportProfile
             ' invoiceFailedRows counts every result whose status is not Failed, which includes
             ' card-only rows and card-creation results. invoiceNotSavedRows counts the Failed
             ' ones. The two messages below follow these counts.
-            Dim invoiceFailedRows = cardErrorRows.Count(Function(r) r.Status <> SilaImportRowStatus.Failed)
+            Dim invoiceFailedRows = Enumerable.Count(cardErrorRows, Function(r) r.Status <> SilaImportRowStatus.Failed)
             Dim invoiceNotSavedRows = cardErrorRows.Count - invoiceFailedRows
             If invoiceFailedRows > 0 Then
                 invoiceResult.Message &= Environment.NewLine _
