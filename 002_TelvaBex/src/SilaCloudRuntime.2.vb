@@ -114,7 +114,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
         ' The tenant is captured so that a refresh which loads another account's profile is
         ' treated as cancellation.
         Dim tenantId = Profile.TenantId
-        If Not Profile.Companies.Any(Function(s) s.Id = companyId) Then Throw New InvalidOperationException("الشركة غير موجودة في حسابك.")
+        If Not Profile.Companies.Any(Function(s) s.CompanyId = companyId) Then Throw New InvalidOperationException("الشركة غير موجودة في حسابك.")
         If UsesScopedDeviceAccess Then
             Await ActivateDeviceAsync(companyId, code, password, cancellation)
             Return
@@ -128,9 +128,9 @@ Partial Public NotInheritable Class SilaCloudRuntime
         End If
         ' This line is reached only from the non-scoped branch, so the steps after the next check
         ' run only if the refresh switched the device to scoped access.
-        If Not Profile.Companies.Any(Function(s) s.Id = companyId) Then Throw New InvalidOperationException("لم يؤكد السيرفر اعتماد الشركة بعد؛ أعد المحاولة.")
+        If Not Profile.Companies.Any(Function(s) s.CompanyId = companyId) Then Throw New InvalidOperationException("لم يؤكد السيرفر اعتماد الشركة بعد؛ أعد المحاولة.")
         If Not UsesScopedDeviceAccess Then Return
-        Dim selected = Profile.Companies.Single(Function(s) s.Id = companyId).DatabaseName
+        Dim selected = Profile.Companies.Single(Function(s) s.CompanyId = companyId).DatabaseName
         Dim shouldRebind = False
         Try
             Await AuthorizeCompanyOpenAsync(selected, cancellation)
