@@ -168,7 +168,7 @@ Partial Public Class FrmMain
     Private Sub ConfigureProductBranding()
         ' If the product name matches neither brand, the images and help item keep their current
         ' state.
-        If String.Equals(SystemTypeName, SilaName, StringComparison.OrdinalIgnoreCase) Then
+        If String.Equals(SystemTypeName, VelratoName, StringComparison.OrdinalIgnoreCase) Then
             PictureSideLogo.Image = BrandImage("Sila_Logo_Side", Function() My.Resources.Sila_Logo_Side, False)
             PictureEditLogo.Image = BrandImage("Sila_BG", Function() My.Resources.Sila_BG, True)
             PictureBoxQR.Image = BrandImage("Sila_WhatsApp_QRCode", Function() My.Resources.Sila_WhatsApp_QRCode, False)
@@ -268,7 +268,7 @@ Partial Public Class FrmMain
             ' The workspace is used only for the Sila product. Any other product gets the classic
             ' shell whatever mode is requested.
             UseSilaWorkspace = mode = SilaMainShellMode.Workspace AndAlso _
-                               String.Equals(SystemTypeName, SilaName, StringComparison.OrdinalIgnoreCase)
+                               String.Equals(SystemTypeName, VelratoName, StringComparison.OrdinalIgnoreCase)
             LoadUserTheme()
             InitializeCrmNavigation()
             SetUserRole(User)
@@ -321,7 +321,7 @@ Partial Public Class FrmMain
         End Try
         ' The 30-second idle delay applies when online or when the desk slimming setting is on. A
         ' failure reading that setting counts as off.
-        SilaWhatsAppWorkerLifecycle.DefaultMaxIdleDelay = If(SilaCloudRuntime.IsOnline OrElse DeskSlimmingAppliance, TimeSpan.FromSeconds(30), New TimeSpan?())
+        SilaWhatsAppWorkerLifecycle.DefaultMaxIdleDelay = If(VelratoCloudRuntime.IsOnline OrElse DeskSlimmingAppliance, TimeSpan.FromSeconds(30), New TimeSpan?())
         SilaWhatsAppQueueRepository.EnqueueCommitted = AddressOf SilaWhatsAppWorkerLifecycle.WakeAll
         LogoutTimer.Enabled = enabled
         ' These three timers stay off whether services are being enabled or disabled.
@@ -409,7 +409,7 @@ Partial Public Class FrmMain
         Try
             ' This runs only for a local (not online) connection, and any failure is ignored
             ' during exit.
-            If OBJ.SQLconn IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(OBJ.SQLconn.ConnectionString) AndAlso Not SilaCloudRuntime.IsOnline Then SilaPostingLocks.TryEnableReadCommittedSnapshot(OBJ.SQLconn.ConnectionString)
+            If OBJ.SQLconn IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(OBJ.SQLconn.ConnectionString) AndAlso Not VelratoCloudRuntime.IsOnline Then SilaPostingLocks.TryEnableReadCommittedSnapshot(OBJ.SQLconn.ConnectionString)
         Catch
         End Try
     End Sub

@@ -43,7 +43,7 @@ Partial Public Class FrmMakhzonMelsavel
             Dim Txt2 As String = ""
             Dim SlahiaDate As String = GridView1.GetFocusedRowCellDisplayText(colSlahiaDate).ToString.Trim
 
-            Txt2 = "سعر البيع: " & SilaNumberDisplayHooks.LegacyCellText(GridView1, GridView1.FocusedRowHandle, colItemSar).ToString.Trim
+            Txt2 = "سعر البيع: " & VelratoNumberDisplayHooks.LegacyCellText(GridView1, GridView1.FocusedRowHandle, colItemSar).ToString.Trim
             ' The expiry line is added only while the expiry column is visible and this row has a
             ' date.
             If GridView1.Columns.ColumnByName(colSlahiaDate.Name).Visible AndAlso SlahiaDate <> "" Then
@@ -102,7 +102,7 @@ Partial Public Class FrmMakhzonMelsavel
 
             Frm.ShowDialog(Me)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmMakhzonMelsavel.BarBarcodeCreator_ItemClick", Me, ex.Message, System.Windows.Forms.MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmMakhzonMelsavel.BarBarcodeCreator_ItemClick", Me, ex.Message, System.Windows.Forms.MessageBoxIcon.Exclamation, "")
         End Try
 
     End Sub

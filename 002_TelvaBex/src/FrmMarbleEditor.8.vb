@@ -122,7 +122,7 @@ Partial Public Class FrmMarbleEditor
         EnsureTrailingRow(False)
         With GridViewOperations
             ' Rows whose operation cannot be resolved are skipped here.
-            For visible = 0 To .DataRowCount - 1
+            For visible As Integer = 0 To .DataRowCount - 1
                 Dim operation = OperationForRow(.GetDataRow(visible))
                 If operation IsNot Nothing AndAlso operation.ServiceItemID <= 0 Then
                     FocusCell(visible, colServiceName, True)
@@ -383,7 +383,7 @@ Partial Public Class FrmMarbleEditor
         Try
             VelratoMarbleMath.ValidateGroupDimensions(draft)
         Catch ex As ArgumentException
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                                                        ex, "FrmMarbleEditor.ConfirmDraft", Me, ex.Message,
                                                        MessageBoxIcon.Information, "")
             Return False

@@ -25,7 +25,6 @@ namespace DevExpress.XtraEditors.Controls
     {
         private static Utils.Localization.XtraLocalizer<StringId> active = new Localizer();
         public static Utils.Localization.XtraLocalizer<StringId> Active { get => active; set => active = value ?? new Localizer(); }
-        public static Utils.Localization.XtraLocalizer<StringId> CreateDefaultLocalizer() => new Localizer();
     }
 }
 
