@@ -821,7 +821,6 @@ Public Enum SilaFinancialReadState
 Complete
 Unavailable
 Denied
-Success
 End Enum
 
 Public Enum SilaAccountCardsAnalysisDimension
@@ -978,7 +977,6 @@ Pending = 0
 Migrated = 1
 Skipped = 2
 Failed = 3
-Success
 End Enum
 
 Public Enum SilaItemMasterMigrationStartupStatus
