@@ -31,7 +31,7 @@ Public NotInheritable Class SilaGridAlignment
     End Sub
 
     ''' <summary>A CustomColumnDisplayText handler: a value spread over several lines shows on one.</summary>
-    Public Shared Sub ShowSingleLineColumnTotal(sender As Object, e As CustomColumnDisplayTextEventArgs)
+    Public Shared Sub ShowSingleLineColumnTotal(sender As Object, e As DevExpress.XtraGrid.Views.Base.CustomColumnDisplayTextEventArgs)
         If e Is Nothing OrElse String.IsNullOrEmpty(e.DisplayText) Then Return
         e.DisplayText = e.DisplayText.Replace(vbCrLf, " ").Replace(vbLf, " ").Replace(vbCr, " ")
     End Sub
