@@ -53,7 +53,7 @@ Friend NotInheritable Class SilaEntryDialogLayout
         ' compared ordinally. Convert.ToString turns Nothing into an empty string.
         If Not (TypeOf form Is frmActivate AndAlso
                 String.Equals(Convert.ToString(SystemTypeName), Convert.ToString(PelvatixName), StringComparison.Ordinal)) Then
-            form.IconOptions.Image = My.Resources.Sila_Logo
+            form.IconOptions.Image = My.Resources.Velrato_Logo
         End If
         ' Fonts are set only on the controls present now. A label named SilaEntryTitle keeps its
         ' header font.
@@ -123,7 +123,7 @@ Friend NotInheritable Class SilaEntryDialogLayout
         panel.RowStyles.Add(New RowStyle(SizeType.Absolute, 3))
 
         ' A logo or caption passed in is restyled in place instead of being created.
-        Dim logo = If(logoControl, New PictureBox() With {.Image = My.Resources.Sila_Logo})
+        Dim logo = If(logoControl, New PictureBox() With {.Image = My.Resources.Velrato_Logo})
         With logo
             .SizeMode = PictureBoxSizeMode.Zoom
             .Dock = DockStyle.Fill
