@@ -214,7 +214,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         ' -1.2345 gives -1.235.
         Return Decimal.Round(value, 3, MidpointRounding.AwayFromZero)
     End Function
-    Private Shared Function Command(con As SqlConnection, tx As SqlTransaction, sql As String, values As Object()) As SqlCommand
+    Private Shared Function Command(con As SqlConnection, tx As SqlTransaction, sql As String, ParamArray values As Object()) As SqlCommand
         Dim cmd As New SqlCommand(sql, con, tx) With {.CommandTimeout = 120}
         ' Values come as name/value pairs. Nothing is sent as SQL null until it is passed as
         ' DBNull, and decimals are sent with precision 28 and scale 6.
