@@ -170,7 +170,7 @@ Partial Public Class FrmArchiveRecord
         End Try
     End Sub
 
-    Private Async Sub CameraClicked(sender As Object, e As EventArgs) Handles BtnSilaScanner.Click
+    Private Async Sub CameraClicked(sender As Object, e As EventArgs) Handles BtnVelratoScanner.Click
         Try
             EnsureContext(True)
             Using scanner As New TaldeTra.FrmSilaScanner()

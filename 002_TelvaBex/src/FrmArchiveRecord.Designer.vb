@@ -32,7 +32,7 @@ Partial Class FrmArchiveRecord
         Me.BtnAttachment = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnPaste = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnScanMulti = New DevExpress.XtraEditors.SimpleButton()
-        Me.BtnSilaScanner = New DevExpress.XtraEditors.SimpleButton()
+        Me.BtnVelratoScanner = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnPhoneUpload = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnRecordAudio = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnGroups = New DevExpress.XtraEditors.SimpleButton()
@@ -393,7 +393,7 @@ Partial Class FrmArchiveRecord
         '
         'BtnSilaScanner
         '
-        ConfigureCommand(Me.BtnSilaScanner, "BtnSilaScanner", "كاميرا",
+        ConfigureCommand(Me.BtnVelratoScanner, "BtnSilaScanner", "كاميرا",
                          "تصوير الورقة بكاميرا المستندات وإضافتها فورًا", "CameraSvg", resources)
         '
         'BtnPhoneUpload
@@ -433,7 +433,7 @@ Partial Class FrmArchiveRecord
         Me.Commands.Controls.Add(Me.BtnAttachment)
         Me.Commands.Controls.Add(Me.BtnPaste)
         Me.Commands.Controls.Add(Me.BtnScanMulti)
-        Me.Commands.Controls.Add(Me.BtnSilaScanner)
+        Me.Commands.Controls.Add(Me.BtnVelratoScanner)
         Me.Commands.Controls.Add(Me.BtnPhoneUpload)
         Me.Commands.Controls.Add(Me.BtnRecordAudio)
         Me.Commands.Controls.Add(Me.BtnGroups)

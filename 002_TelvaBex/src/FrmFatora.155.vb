@@ -12,7 +12,7 @@ Partial Public Class FrmFatora : Inherits DevExpress.XtraEditors.XtraForm
         NewInvoice = 4
     End Enum
 
-    Friend Delegate Sub CrmHeaderSavedEventHandler(ByVal documentType As Integer, ByVal documentId As Long)
+    Public Delegate Sub CrmHeaderSavedEventHandler(ByVal documentType As Integer, ByVal documentId As Long)
 
     Private Enum EntryGlyphKind
         None = 0

@@ -29,5 +29,5 @@ Partial Public Class FrmFinancialVoucher
     ''' <summary>
     ''' Handlers receive the reminder item the user acknowledged as read.
     ''' </summary>
-    Friend Delegate Sub ReminderReadAcknowledgedEventHandler(ByVal item As VelratoReminderItem)
+    Public Delegate Sub ReminderReadAcknowledgedEventHandler(ByVal item As VelratoReminderItem)
 End Class
