@@ -125,7 +125,7 @@ Partial Public Class FrmBranchServerSetup
     Friend Property MainDeviceMarkReader As Func(Of Boolean) = Function() My.Settings.IsMainServer
     Friend Property MainDeviceKeeper As Action = AddressOf KeepMainDeviceMark
     Friend Property BranchOnlyMarkReader As Func(Of Boolean) = AddressOf VelratoServicePaths.BranchOnlyMarked
-    Friend Property MainDeviceReleaser As Func(Of Boolean) = AddressOf SilaBranchMigration.ReleaseMainMarkOfBranchPc
+    Friend Property MainDeviceReleaser As Func(Of Boolean) = AddressOf VelratoBranchMigration.ReleaseMainMarkOfBranchPc
     Friend Property ServiceIdentityGranter As Func(Of String, Boolean) = AddressOf VelratoBranchRemoteCopy.GrantServiceIdentity
     Friend Property ServiceReconfigurer As Func(Of Integer) = AddressOf ReconfigureService
     Friend Property CompanyLinkAdopter As Func(Of String, SilaBranchCompanyLinkResult) = AddressOf SilaBranchCompanyLink.TryAdopt

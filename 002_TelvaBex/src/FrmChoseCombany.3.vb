@@ -197,7 +197,7 @@ Partial Public Class FrmChoseCombany
                 Return
             End If
 
-            Dim updateResult = VelratoDirectUpdateInstaller.TryApply(
+            Dim updateResult = SilaDirectUpdateInstaller.TryApply(
             applicationRoot,
             updateRoot,
             Sub(message) LogDirectUpdateEvent(message))
@@ -247,7 +247,7 @@ Partial Public Class FrmChoseCombany
 
     Private Sub FrmChoseCombany_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         VelratoUpdateHealthSignal.TrySignalFromEnvironment()
-        ReleaseInformation.Text = VelratoReleaseInformation.Caption()
+        ReleaseInformation.Text = SilaReleaseInformation.Caption()
 
         UpdateCompanySelectionSupportAvailability()
         Threading.Thread.CurrentThread.CurrentUICulture = New System.Globalization.CultureInfo("ar")
@@ -452,7 +452,7 @@ Partial Public Class FrmChoseCombany
             Return
         End If
 
-        loadResult = VelratoCompanyRegistryLoadCoordinator.Load(
+        loadResult = SilaCompanyRegistryLoadCoordinator.Load(
             Function() LoadCompanyRegistryTable(BuildCompanyRegistryConnectionString()),
             AddressOf ClassifyCompanyRegistryFailure,
             Nothing)
@@ -585,13 +585,13 @@ Partial Public Class FrmChoseCombany
     End Function
 
     Private Function IsCompanyRegistryConfirmedAbsent() As Boolean
-        Return VelratoCompanyRegistryProvisioning.IsRegistryDatabaseConfirmedAbsent(
+        Return SilaCompanyRegistryProvisioning.IsRegistryDatabaseConfirmedAbsent(
             BuildCompanyRegistryMasterConnectionString(),
             My.Settings.Company_db)
     End Function
 
     Private Function IsCompanyRegistryConfirmedPresent() As Boolean
-        Return VelratoCompanyRegistryProvisioning.IsRegistryDatabaseConfirmedPresent(
+        Return SilaCompanyRegistryProvisioning.IsRegistryDatabaseConfirmedPresent(
             BuildCompanyRegistryMasterConnectionString(),
             My.Settings.Company_db)
     End Function
@@ -632,7 +632,7 @@ Partial Public Class FrmChoseCombany
                 If sqlException.Number = 208 AndAlso Me.IsCompanyRegistryConfirmedPresent() Then
                     Return SilaCompanyRegistryLoadFailureKind.RegistryTableMissing
                 End If
-                Return VelratoCompanyRegistryLoadCoordinator.ClassifySqlFailure(sqlException.Number, sqlException.Message)
+                Return SilaCompanyRegistryLoadCoordinator.ClassifySqlFailure(sqlException.Number, sqlException.Message)
             End If
 
             current = current.InnerException

@@ -71,7 +71,7 @@ Partial Public Class FrmFatora
             If Not SilaPermissionEvaluator.CanExecuteDocument(CLng(Me.FormType_Number), "Print", False) Then Throw New UnauthorizedAccessException("تغيرت صلاحية طباعة الفاتورة.")
             If headerTable Is Nothing OrElse headerTable.Rows.Count <> 1 Then Throw New InvalidOperationException("تعذر قراءة رأس فاتورة الرخام.")
             Dim headerRow As DataRow = headerTable.Rows(0)
-            Dim reportHeader As New SilaMarbleReportHeader() With {
+            Dim reportHeader As New VelratoMarbleReportHeader() With {
                 .InvoiceNumber = GetPrintText(headerRow, "InvoiceNumber", ""),
                 .InvoiceDate = GetPrintDateText(headerRow, "InvoiceDate", CStr(dateFormat)),
                 .CustomerName = GetPrintText(headerRow, "CustomerName", ""),

@@ -179,7 +179,7 @@ Partial Public Class FrmFatora
                     Dim acceptedBaseline As String = If(IsIntegratedExpenseDocument,
                         GetInvoiceDocumentSnapshot(OBJ.SQLconn.ConnectionString, OBJ.ToDec(FatoraID.Text), DocumentType_Sheet),
                         SilaInvoiceDocumentPostingService.CaptureSnapshot(OBJ.SQLconn.ConnectionString, OBJ.ToDec(FatoraID.Text), DocumentType_Sheet, FormType_Number))
-                    SilaInvoiceDocumentLifecycleService.RestoreAsDraft(
+                    VelratoInvoiceDocumentLifecycleService.RestoreAsDraft(
                         OBJ.SQLconn.ConnectionString,
                         OBJ.ToDec(FatoraID.Text),
                         DocumentType_Sheet,

@@ -435,13 +435,13 @@ ByVal fastEdit As Boolean)
             Next
         End If
 
-        Dim uiRows As New System.ComponentModel.BindingList(Of VelratoManufacturingContributionUiRow)()
+        Dim uiRows As New System.ComponentModel.BindingList(Of SilaManufacturingContributionUiRow)()
         For Each item As VelratoManufacturingBatchContribution In
             _manufacturingBatchDocument.Contributions
             ' When no output or raw line matches, the grid shows the numeric IDs instead of names.
             Dim output As SilaManufacturingBatchOutput =
                 outputs.FirstOrDefault(Function(row) row.OutputLineID = item.OutputLineID)
-            uiRows.Add(New VelratoManufacturingContributionUiRow With {
+            uiRows.Add(New SilaManufacturingContributionUiRow With {
                 .Contribution = item,
                 .Product = If(output Is Nothing,
                               item.OutputLineID.ToString(),
@@ -521,7 +521,7 @@ ByVal fastEdit As Boolean)
                 column.AppearanceCell.Options.UseTextOptions = True
                 column.AppearanceCell.TextOptions.VAlignment =
                     DevExpress.Utils.VertAlignment.Center
-                VelratoGridAlignment.CenterColumn(column)
+                SilaGridAlignment.CenterColumn(column)
                 If columnName.EndsWith("Quantity") Then
                     column.DisplayFormat.FormatType =
                         DevExpress.Utils.FormatType.Numeric

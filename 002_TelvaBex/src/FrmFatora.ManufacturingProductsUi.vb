@@ -177,7 +177,7 @@ Partial Public Class FrmFatora
         If _manufacturingProductsUi IsNot Nothing OrElse OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing Then Return
         ' The page is created for every form type but shown only for type 14. Later state updates
         ' toggle it.
-        _manufacturingProductsPage = New SilaManufacturingProductsPage() With {.PageVisible = CBool(FormType_Number = 14)}
+        _manufacturingProductsPage = New VelratoManufacturingProductsPage() With {.PageVisible = CBool(FormType_Number = 14)}
         _manufacturingProductsUi = New VelratoManufacturingProductsGridUi() With {.Dock = DockStyle.Fill, .MutationAllowed = AddressOf ManufacturingBatchCanInteract, .MutationDeniedReason = AddressOf ManufacturingBatchEditBlockedReason}
         _manufacturingProductsUi.ConfigureItemMenu = AddressOf ConfigureManufacturingItemMenu
         AddHandler _manufacturingProductsUi.ProductActionRequested, AddressOf ManufacturingProductActionRequested

@@ -56,7 +56,7 @@ Partial Public Class FrmGarmetraAmal
                 End If
             Catch
             End Try
-            Dim Request As New SilaProductionReceiptRequest() With {
+            Dim Request As New VelratoProductionReceiptRequest() With {
                 .SheetID = SheetNumber,
                 .WorkOrderID = OBJ.ToDec(GarmetraAmalID.Text, Nothing),
                 .TreeID = OBJ.ToDec(TreeDr("TreeID_TahtAltashgelCost"), Nothing),
@@ -87,7 +87,7 @@ Partial Public Class FrmGarmetraAmal
                 End If
                 Request.ExpiryDate = SlahiaDate
             End If
-            Dim Result As SilaProductionReceiptResult = SilaProductionReceiptService.CreateDraft(ConnectionString, Request, Nothing)
+            Dim Result As VelratoProductionReceiptResult = VelratoProductionReceiptService.CreateDraft(ConnectionString, Request, Nothing)
 
             ' When Result.WasExisting is set, no message is shown, but its FatoraID is still
             ' returned.

@@ -419,7 +419,7 @@ Partial Public Class FrmMain
             ' The async warm-up is not awaited, so only exceptions thrown synchronously reach this
             ' Catch.
             VelratoInvoiceStartupCache.WarmUpMainInvoiceDataAsync(Threading.CancellationToken.None)
-            SilaInvoiceSidePanelPreferences.WarmFromDatabase(TelvaBexModule.OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(User, Nothing)))
+            VelratoInvoiceSidePanelPreferences.WarmFromDatabase(TelvaBexModule.OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(User, Nothing)))
         Catch
         End Try
     End Sub

@@ -500,11 +500,11 @@ Partial Public Class FrmMain
 
     Private Sub StartIdleLogoutWatch()
         ' The timer runs only when a positive idle limit is configured for the user.
-        IdleLogoutTimer.Enabled = SilaIdleLogout.ConfiguredMinutes(UserDr) > 0
+        IdleLogoutTimer.Enabled = VelratoIdleLogout.ConfiguredMinutes(UserDr) > 0
     End Sub
 
     Private Sub IdleLogoutTimer_Tick(sender As Object, e As EventArgs) Handles IdleLogoutTimer.Tick
-        If SilaIdleLogout.ShouldLogout(UserDr) Then PerformIdleLogout()
+        If VelratoIdleLogout.ShouldLogout(UserDr) Then PerformIdleLogout()
     End Sub
 
     ''' <summary>Closes every other open form and re-runs the startup flow, as a fresh login.</summary>

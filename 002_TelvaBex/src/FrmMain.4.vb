@@ -244,7 +244,7 @@ Partial Class FrmMain
     Private Sub ResumeArchiveSearchQueue(ByVal sender As Object, ByVal e As EventArgs) _
         Handles Me.Shown
         Try
-            VelratoArchiveIndexRuntime.ResumeRequested(SilaArchiveCenterRuntime.CreateStore())
+            SilaArchiveIndexRuntime.ResumeRequested(SilaArchiveCenterRuntime.CreateStore())
         Catch
         End Try
     End Sub
@@ -319,7 +319,7 @@ Partial Class FrmMain
         Handles Me.Shown
         ' Each install is guarded separately, so a failure in one does not skip the other.
         Try
-            VelratoGuideAttach.Install()
+            SilaGuideAttach.Install()
         Catch
         End Try
         Try
@@ -388,7 +388,7 @@ Partial Class FrmMain
                                   String.Equals(city.Code, selectedCityCode,
                                                 StringComparison.OrdinalIgnoreCase)) Then Return
 
-        Using dialog As New FrmVelratoReligiousCitySetup(runtime)
+        Using dialog As New FrmSilaReligiousCitySetup(runtime)
             dialog.ShowDialog(Me)
         End Using
     End Sub
@@ -543,8 +543,8 @@ Partial Class FrmMain
         ' Math.Max keeps the width at 1 or more when the client area is 0, for example while
         ' minimized.
         Dim parentWidth = Math.Max(1, ClientSize.Width)
-        Dim cardSize = VelratoReligiousPanelLayoutPolicy.GetHorizontalCardSize(Me, parentWidth)
-        Dim cardMargin = VelratoReligiousPanelLayoutPolicy.GetBottomRightMargin(Me)
+        Dim cardSize = SilaReligiousPanelLayoutPolicy.GetHorizontalCardSize(Me, parentWidth)
+        Dim cardMargin = SilaReligiousPanelLayoutPolicy.GetBottomRightMargin(Me)
 
         pnlClassicReligiousHost.Size = cardSize
         ' Anchors the card to the bottom-right of SidePanelFill, clamped to the margin. For

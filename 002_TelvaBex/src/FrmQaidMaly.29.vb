@@ -132,7 +132,7 @@ Partial Public Class FrmQaidMaly
         If dashPos > 0 Then
             Dim numPart As String = text.Substring(0, dashPos).Trim
             If numPart.All(AddressOf Char.IsDigit) Then
-                Return VelratoAccountDisplay.NumberAndName(text.Substring(0, dashPos).Trim, text.Substring(dashPos + 1).Trim)
+                Return SilaAccountDisplay.NumberAndName(text.Substring(0, dashPos).Trim, text.Substring(dashPos + 1).Trim)
             End If
         End If
 

@@ -190,7 +190,7 @@ Partial Public Class FrmSetting
         ' Set before the build, so a failed build is not retried while this form stays open.
         storeSettingsAdded = True
         SilaStoreDesktop.TryAction(Sub()
-                                       XtraTabPageStore.Controls.Add(New SilaStoreSettingsControl(SilaStoreDesktop.Repository()))
+                                       XtraTabPageStore.Controls.Add(New VelratoStoreSettingsControl(SilaStoreDesktop.Repository()))
                                    End Sub)
     End Sub
 
@@ -271,7 +271,7 @@ Partial Public Class FrmSetting
         OfflineStatusLabel.Text = "جارٍ قراءة حالة النسخ المحلية..."
         Dim t As String
         Try
-            t = Await SilaBranchOfflineStatusLine.ReadAsync(TelvaBexModule.OBJ.SQLconn.ConnectionString)
+            t = Await VelratoBranchOfflineStatusLine.ReadAsync(TelvaBexModule.OBJ.SQLconn.ConnectionString)
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             t = "تُعرض الفروع التي لها نسخة محلية بعد الاتصال بالشركة."
         End Try

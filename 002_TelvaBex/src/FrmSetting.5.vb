@@ -403,7 +403,7 @@ Partial Public Class FrmSetting
     Private Sub ApplySilaAiTab()
         Dim eligible As Boolean = VelratoPrivateFeatures.IsEligible()
         XtraTabPage4.PageVisible = eligible
-        If eligible Then LabelSilaAiStatus.Text = SilaAiSettingsStatus.BuildLine()
+        If eligible Then LabelSilaAiStatus.Text = VelratoAiSettingsStatus.BuildLine()
     End Sub
 
     Private Sub RefreshExpirySetting()

@@ -173,7 +173,7 @@ Partial Public Class FrmSetting
         Dim turnedOn As List(Of String) = BuildSwitchedOnSettings()
         If turnedOn.Count = 0 Then Return results
         Try
-            results = SilaActivityProvisioning.Apply(turnedOn,
+            results = VelratoActivityProvisioning.Apply(turnedOn,
                 VelratoFinancialStatementsSchemaService.ResolveConnectionString(""), CLng(OBJ.ToDec(User, Nothing)))
         Catch ex As Exception
             ' Turns an exception into one failed result, so the user still sees the warning below.

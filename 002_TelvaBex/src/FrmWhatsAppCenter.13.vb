@@ -123,12 +123,12 @@ Partial Public Class FrmWhatsAppCenter
             End If
         Catch _e As OperationCanceledException
             QrStatusTimer.Enabled = False
-        Catch refused As SilaWhatsAppSeatRefusedException
+        Catch refused As VelratoWhatsAppSeatRefusedException
             RecordCenterFailure(refused, "WA_RESOURCE_SEAT_REQUIRED")
             QrStatusTimer.Enabled = False
             ShowQrPayload(Nothing)
             RefreshConnectionStatus()
-            LblQrState.Text = SilaWhatsAppFailureDiagnostics.SeatRefusalUserMessage(refused.DenialCode)
+            LblQrState.Text = VelratoWhatsAppFailureDiagnostics.SeatRefusalUserMessage(refused.DenialCode)
             SetStatus(LblQrState.Text)
         Catch ex As Exception
             RecordCenterFailure(ex, "WA_QR_STATUS_REFRESH_FAILED")

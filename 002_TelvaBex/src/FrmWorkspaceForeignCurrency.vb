@@ -69,11 +69,11 @@ Public Class FrmWorkspaceForeignCurrency
     ''' </summary>
     Private Sub ScheduleIdleAutoLoad()
         If Not VelratoWorkspacePerformanceOptions.AutoLoadAnalytics OrElse
-           SilaWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceIdleAutoLoadHealthState.Healthy Then
+           VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceAutoLoadHealthState.Healthy Then
             moduleDashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
             Return
         End If
-        SilaWorkspaceIdleAutoLoadCoordinator.Schedule(New SilaWorkspaceIdleAutoLoadRequest() With {
+        VelratoWorkspaceIdleAutoLoadCoordinator.Schedule(New VelratoWorkspaceIdleAutoLoadRequest() With {
             .ModuleKey = SchedulerModuleKey,
             .CanExecute = Function() _autoLoadEligibility.CanStartAutomaticLoad() AndAlso CanContinueIdleAutoLoad(),
             .CanContinue = AddressOf CanContinueIdleAutoLoad,
@@ -140,7 +140,7 @@ Public Class FrmWorkspaceForeignCurrency
         End Try
     End Sub
     Private Sub CancelIdleAutoLoad()
-        SilaWorkspaceIdleAutoLoadCoordinator.CancelModule(SchedulerModuleKey)
+        VelratoWorkspaceIdleAutoLoadCoordinator.CancelModule(SchedulerModuleKey)
     End Sub
     ''' <summary>
     ''' Bumping _refreshVersion stops a running refresh between its stages. The pending reveal is
@@ -149,7 +149,7 @@ Public Class FrmWorkspaceForeignCurrency
     Private Sub LifecycleCancelPendingLoads() Implements ISilaWorkspaceModuleLifecycle.CancelPendingLoads
         Interlocked.Increment(_refreshVersion)
         _autoReveal.Abandon()
-        If SilaWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceIdleAutoLoadHealthState.Healthy Then
+        If VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceAutoLoadHealthState.Healthy Then
             moduleDashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
         End If
         CancelCurrentLoad()
@@ -393,7 +393,7 @@ Public Class FrmWorkspaceForeignCurrency
     ''' for the eligibility rules.
     ''' </summary>
     Private Sub BeginExplicitLoad()
-        SilaWorkspaceIdleAutoLoadCoordinator.CancelForExplicitRequest(SchedulerModuleKey)
+        VelratoWorkspaceIdleAutoLoadCoordinator.CancelForExplicitRequest(SchedulerModuleKey)
         _autoLoadEligibility.RecordManualLoad()
     End Sub
 

@@ -710,7 +710,7 @@ Partial Public Class FrmWorkspaceManufacturing
     Private Sub BeginExplicitLoad()
         ' Any user-triggered load cancels the pending idle auto-load and is recorded as a manual
         ' load.
-        SilaWorkspaceIdleAutoLoadCoordinator.CancelForExplicitRequest(SchedulerModuleKey)
+        VelratoWorkspaceIdleAutoLoadCoordinator.CancelForExplicitRequest(SchedulerModuleKey)
         _autoLoadEligibility.RecordManualLoad()
     End Sub
 
@@ -718,11 +718,11 @@ Partial Public Class FrmWorkspaceManufacturing
         ' When auto-load is off or the coordinator is unhealthy, the dashboard waits for an
         ' explicit refresh instead.
         If Not VelratoWorkspacePerformanceOptions.AutoLoadAnalytics OrElse
-           SilaWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceHealthState.Healthy Then
+           VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceAutoLoadHealthState.Healthy Then
             dashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
             Return
         End If
-        SilaWorkspaceIdleAutoLoadCoordinator.Schedule(New SilaWorkspaceIdleAutoLoadRequest() With {
+        VelratoWorkspaceIdleAutoLoadCoordinator.Schedule(New VelratoWorkspaceIdleAutoLoadRequest() With {
             .ModuleKey = SchedulerModuleKey,
             .CanExecute = Function() _autoLoadEligibility.CanStartAutomaticLoad() AndAlso CanContinueIdleAutoLoad(),
             .CanContinue = AddressOf CanContinueIdleAutoLoad,
@@ -786,7 +786,7 @@ Partial Public Class FrmWorkspaceManufacturing
     End Sub
 
     Private Sub CancelIdleAutoLoad()
-        SilaWorkspaceIdleAutoLoadCoordinator.CancelModule(SchedulerModuleKey)
+        VelratoWorkspaceIdleAutoLoadCoordinator.CancelModule(SchedulerModuleKey)
     End Sub
 
     Private Sub LifecycleCancelPendingLoads() Implements ISilaWorkspaceModuleLifecycle.CancelPendingLoads
@@ -794,7 +794,7 @@ Partial Public Class FrmWorkspaceManufacturing
         ' stage.
         Interlocked.Increment(_refreshVersion)
         _autoReveal.Abandon()
-        If SilaWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceHealthState.Healthy Then
+        If VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceAutoLoadHealthState.Healthy Then
             dashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
         End If
         CancelAndDispose(_analyticsCancellation)

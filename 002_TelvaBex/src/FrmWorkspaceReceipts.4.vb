@@ -81,7 +81,7 @@ Partial Public Class FrmWorkspaceReceipts
         Me.BeginLoading()
         Try
             Me.dashboard.ClearError()
-            Dim snapshot = Await VelratoWorkspaceAnalyticsExecutionGate.RunAsync(
+            Dim snapshot = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(
                 Me.SchedulerModuleKey,
                 Async Function(tokenValue As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot)
                     Return Await ReceiptWorkspaceDashboardDataLoader.LoadAnalyticsAsync(Me._documentModuleService, context, tokenValue).ConfigureAwait(True)

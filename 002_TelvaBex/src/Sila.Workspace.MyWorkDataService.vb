@@ -111,7 +111,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
           "CASE WHEN " & pendingCondition & " THEN N'" & ReceiptPendingStatusText & "' ELSE N'" & ReceiptApprovedStatusText & "' END AS StatusText, " &
           "CASE WHEN " & pendingCondition & " THEN " & PendingStatusKind.ToString(CultureInfo.InvariantCulture) & " ELSE " & ApprovedStatusKind.ToString(CultureInfo.InvariantCulture) & " END AS StatusKind " &
           "FROM TblEsal e JOIN TblSheet s ON s.SheetID=e.DocumentType LEFT JOIN TblTree t ON t.TreeID=" & ReceiptAccountIdExpression(types) & " " &
-          "WHERE" & SilaReceiptsWorkspaceDataService.BuildScopedDocumentFilter("e", "s", " AND e.DocumentDate>=@MyWorkFromDate", "s.DocumentType IN (" & typesText & ")") & " AND e.SaveUser=" & userNo.ToString(CultureInfo.InvariantCulture) & " " &
+          "WHERE" & VelratoReceiptsWorkspaceDataService.BuildScopedDocumentFilter("e", "s", " AND e.DocumentDate>=@MyWorkFromDate", "s.DocumentType IN (" & typesText & ")") & " AND e.SaveUser=" & userNo.ToString(CultureInfo.InvariantCulture) & " " &
           "ORDER BY CASE WHEN " & pendingCondition & " THEN 0 ELSE 1 END,e.DocumentDate DESC,e.EsalID DESC"
     End Function
 
@@ -127,13 +127,13 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
                 Where(Function(value) value > 0).
                 Distinct().
                 OrderBy(Function(value) value).
-                GroupBy(Function(value) SilaWorkspaceReceiptAnalyticsContract.PrimaryAccountColumn(
-                    SilaWorkspaceReceiptAnalyticsContract.ResolvePerspective(
+                GroupBy(Function(value) VelratoWorkspaceReceiptAnalyticsContract.PrimaryAccountColumn(
+                    VelratoWorkspaceReceiptAnalyticsContract.ResolvePerspective(
                         value,
                         VelratoWorkspaceReceiptAccountPerspective.Automatic))).
                 ToList())
         Dim primaryColumn As String =
-            SilaWorkspaceReceiptAnalyticsContract.PrimaryAccountColumn(
+            VelratoWorkspaceReceiptAnalyticsContract.PrimaryAccountColumn(
                 VelratoWorkspaceReceiptAccountPerspective.Automatic)
         Dim mappedGroups As List(Of IGrouping(Of String, Integer)) = (
             groups.
@@ -158,19 +158,19 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
         ' Amount is the sum of ma over the entry's scoped lines only. An entry whose scoped lines
         ' have no ma shows 0.
         Dim amountSelection As String = If(canViewAmounts,
-            " CAST(ISNULL((SELECT SUM(ISNULL(qd.ma,0)) FROM TblQaid qd WHERE qd.QaidID=n.QaidID AND " & SilaJournalsWorkspaceDataService.BuildScopedLinePredicate("qd") & "),0) AS decimal(38,3)) AS Amount,",
+            " CAST(ISNULL((SELECT SUM(ISNULL(qd.ma,0)) FROM TblQaid qd WHERE qd.QaidID=n.QaidID AND " & VelratoJournalsWorkspaceDataService.BuildScopedLinePredicate("qd") & "),0) AS decimal(38,3)) AS Amount,",
             String.Empty)
 
         Return "SELECT TOP(" & MaximumDocuments.ToString(CultureInfo.InvariantCulture) & ") " &
             "s.DocumentType AS DocumentType,n.QaidID AS DocumentID,n.DocumentType AS SheetID,n.DocumentID AS QaidMalyID, " &
             "COALESCE(NULLIF((SELECT TOP(1) dt.DocumentTypeName FROM TblDocumentType dt WHERE dt.DocumentType=s.DocumentType),N''),s.SheetName) AS DocumentTypeName, " &
             "ISNULL(CONVERT(nvarchar(50),n.DocumentNo),N'') AS DocumentNo,ISNULL(s.SheetName,N'') AS SheetName, " &
-            "ISNULL((SELECT TOP(1) ISNULL(NULLIF(t1.TreeName,N''),N'') FROM TblQaid q1 LEFT JOIN TblTree t1 ON t1.TreeID=q1.TreeID WHERE q1.QaidID=n.QaidID AND " & SilaJournalsWorkspaceDataService.BuildScopedLinePredicate("q1") & " AND ISNULL(q1.ma,0)>0 ORDER BY ISNULL(q1.ma,0) DESC,q1.IDNumber),N'') AS AccountName,n.DocumentDate," & LastSavedColumn("n") & amountSelection & " " &
+            "ISNULL((SELECT TOP(1) ISNULL(NULLIF(t1.TreeName,N''),N'') FROM TblQaid q1 LEFT JOIN TblTree t1 ON t1.TreeID=q1.TreeID WHERE q1.QaidID=n.QaidID AND " & VelratoJournalsWorkspaceDataService.BuildScopedLinePredicate("q1") & " AND ISNULL(q1.ma,0)>0 ORDER BY ISNULL(q1.ma,0) DESC,q1.IDNumber),N'') AS AccountName,n.DocumentDate," & LastSavedColumn("n") & amountSelection & " " &
             "CASE WHEN " & waitCondition & " THEN N'" & JournalPendingStatusText & "' ELSE N'" & JournalPostedStatusText & "' END AS StatusText, " &
             "CASE WHEN " & waitCondition & " THEN " & PendingStatusKind.ToString(CultureInfo.InvariantCulture) & " ELSE " & ApprovedStatusKind.ToString(CultureInfo.InvariantCulture) & " END AS StatusKind " &
             "FROM TblQaidNo n JOIN TblSheet s ON s.SheetID=n.DocumentType " &
-            "WHERE" & SilaJournalsWorkspaceDataService.BuildScopedHeaderFilter("n", "s", " AND n.DocumentDate>=@MyWorkFromDate") &
-            " AND EXISTS(SELECT 1 FROM TblQaid qx WHERE qx.QaidID=n.QaidID AND " & SilaJournalsWorkspaceDataService.BuildScopedLinePredicate("qx") & ")" &
+            "WHERE" & VelratoJournalsWorkspaceDataService.BuildScopedHeaderFilter("n", "s", " AND n.DocumentDate>=@MyWorkFromDate") &
+            " AND EXISTS(SELECT 1 FROM TblQaid qx WHERE qx.QaidID=n.QaidID AND " & VelratoJournalsWorkspaceDataService.BuildScopedLinePredicate("qx") & ")" &
             " AND n.SaveUser=" & userNo.ToString(CultureInfo.InvariantCulture) & " " &
             "ORDER BY CASE WHEN " & waitCondition & " THEN 0 ELSE 1 END,n.DocumentDate DESC,n.QaidID DESC"
     End Function
@@ -360,7 +360,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
            kpiContext.DocumentType > 0 AndAlso
            types.Contains(kpiContext.DocumentType) Then
             context = CreateMetricsContext(kpiContext, canViewAmounts)
-            metricsSql = SilaReceiptsWorkspaceDataService.BuildWorkspaceMetricsQuery(context)
+            metricsSql = VelratoReceiptsWorkspaceDataService.BuildWorkspaceMetricsQuery(context)
         End If
 
         If metricsSql.Length = 0 Then
@@ -372,8 +372,8 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
             result,
             documentsSql,
             metricsSql,
-            SilaReceiptsWorkspaceDataService.WorkspaceMetricParameters(context),
-            Function(row) SelectKpiSlots(SilaReceiptsWorkspaceDataService.ReadWorkspaceMetrics(context, row), ReceiptKpiSlots, canViewAmounts),
+            VelratoReceiptsWorkspaceDataService.WorkspaceMetricParameters(context),
+            Function(row) SelectKpiSlots(VelratoReceiptsWorkspaceDataService.ReadWorkspaceMetrics(context, row), ReceiptKpiSlots, canViewAmounts),
             context.DocumentType,
             cancellationToken).ConfigureAwait(False)
     End Function
@@ -397,7 +397,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
         ' is checked here.
         If includeKpis AndAlso kpiContext IsNot Nothing AndAlso kpiContext.DocumentType = 11 Then
             context = CreateMetricsContext(kpiContext, canViewAmounts)
-            metricsSql = SilaJournalsWorkspaceDataService.BuildWorkspaceMetricsQuery(context)
+            metricsSql = VelratoJournalsWorkspaceDataService.BuildWorkspaceMetricsQuery(context)
         End If
 
         If metricsSql.Length = 0 Then
@@ -408,8 +408,8 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
             result,
             documentsSql,
             metricsSql,
-            SilaJournalsWorkspaceDataService.WorkspaceMetricParameters(context),
-            Function(row) SelectKpiSlots(SilaJournalsWorkspaceDataService.ReadWorkspaceMetrics(context, row), JournalKpiSlots, canViewAmounts),
+            VelratoJournalsWorkspaceDataService.WorkspaceMetricParameters(context),
+            Function(row) SelectKpiSlots(VelratoJournalsWorkspaceDataService.ReadWorkspaceMetrics(context, row), JournalKpiSlots, canViewAmounts),
             context.DocumentType,
             cancellationToken).ConfigureAwait(False)
     End Function

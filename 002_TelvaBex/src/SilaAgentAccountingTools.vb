@@ -601,7 +601,7 @@ Public NotInheritable Class SilaAgentAccountingTools
         If Not VelratoAgentDimensionTools.ResolveBranchScope(ctx, SilaAgentText.Str(args, "branch"), fromBranch, toBranch, branchError) Then
             Return SilaAgentToolResult.Fail(branchError)
         End If
-        Dim result = SilaNativeInventoryCostReconciliation.Read(studio, fromDate, toDate, itemId, storeId, treeCostId, projectId, fromBranch, ctx.CancellationToken)
+        Dim result = VelratoNativeInventoryCostReconciliation.Read(studio, fromDate, toDate, itemId, storeId, treeCostId, projectId, fromBranch, ctx.CancellationToken)
         SilaAgentFinancialReadBridge.DemandSession(ctx, studio)
         If result.Rows.Count = 0 Then Return SilaAgentToolResult.Text("لا توجد مستندات بيع أو مردود بيع ضمن الفترة والاختيارات المحددة.", 0)
         Dim title = "مطابقة تكلفة البيع مع القيد"
@@ -731,7 +731,7 @@ Public NotInheritable Class SilaAgentAccountingTools
     ''' </summary>
     Private Shared Function NativeAnalysisChoice(context As VelratoReportStudioContext, key As String, text As String) As Long
         If String.IsNullOrWhiteSpace(text) Then Return 0
-        Dim rows = SilaReportStudioEntityResolution.Choices(context, key, text, Nothing)
+        Dim rows = VelratoReportStudioEntityResolution.Choices(context, key, text, Nothing)
         If rows.Count <> 1 Then Throw New ArgumentException("الاختيار غير محدد بدقة. اكتب الاسم الكامل أو الرقم الظاهر في المنظومة.")
         Dim id As Long
         ' NumberStyles.None accepts plain digits only. "42" parses, while " 42", "-3", "+7" and

@@ -56,7 +56,7 @@ Friend NotInheritable Class SilaReportStudioWorker
             Try
                 token.ThrowIfCancellationRequested()
                 Using SilaReportStudioService.EnterActor(context)
-                    source.SetResult(SilaReportStudioRenderer.Render(context, definition, run))
+                    source.SetResult(VelratoReportStudioRenderer.Render(context, definition, run))
                 End Using
             Catch ex As Exception
                 source.SetException(ex)
@@ -109,7 +109,7 @@ Friend NotInheritable Class SilaReportStudioWorker
             Case "catalog" : result = SilaReportStudioService.Catalog(context)
             Case "generate" : result = Await SilaReportStudioService.GenerateAsync(context, CStr(payload("prompt")), TryCast(payload("definition"), JObject), token, TryCast(payload("dialogue"), JObject), requestID, TryCast(payload("history"), JArray)).ConfigureAwait(False)
             Case "analyze"
-                Dim analyst = Await SilaReportStudioAnalyst.AskAsync(context, CStr(payload("prompt")), TryCast(payload("definition"), JObject), TryCast(payload("history"), JArray), Nothing, token).ConfigureAwait(False)
+                Dim analyst = Await VelratoReportStudioAnalyst.AskAsync(context, CStr(payload("prompt")), TryCast(payload("definition"), JObject), TryCast(payload("history"), JArray), Nothing, token).ConfigureAwait(False)
                 result = New JObject(New JProperty("kind", analyst.Kind), New JProperty("message", If(analyst.Message, "")), New JProperty("choices", If(analyst.Choices, New JArray())), New JProperty("suggestions", If(analyst.Suggestions, New JArray())))
                 If analyst.Kind = "result" AndAlso analyst.Definition IsNot Nothing AndAlso analyst.Run IsNot Nothing AndAlso analyst.Run.Ok Then
                     Dim rendered = Await RenderAsync(context, analyst.Definition, analyst.Run, token).ConfigureAwait(False)

@@ -379,7 +379,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Dim parentId As Long = If(row.ResolvedIds.ContainsKey("ParentID"),
                                       row.GetResolvedId("ParentID"), context.TreeParentID)
             Dim problem As String = VelratoTreeImportProfile.CheckParentById(c, tx, parentId)
-            Dim parent As SilaImportAccountInfo = accounts.ById(parentId)
+            Dim parent As VelratoImportAccountInfo = accounts.ById(parentId)
             ' Parent id 0 stands for the top level and needs no parent record.
             If problem = "" AndAlso parentId <> 0 AndAlso parent Is Nothing Then
                 problem = "الحساب الرئيسي غير موجود."

@@ -706,13 +706,13 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
         If options Is Nothing Then Throw New ArgumentNullException(NameOf(options))
         If sampleLimit < 0 Then Throw New ArgumentOutOfRangeException(NameOf(sampleLimit))
 
-        Dim samples As New List(Of SilaWhatsAppBatchPreviewRecipient)()
+        Dim samples As New List(Of VelratoWhatsAppBatchPreviewRecipient)()
         For Each row In If(rows, Enumerable.Empty(Of VelratoWhatsAppImportRow)())
             If row Is Nothing OrElse Not row.Selected OrElse Not row.IsEligible Then Continue For
             ' Samples are the first selected, eligible rows, up to sampleLimit. Skipped rows do
             ' not use up the limit, and a limit of 0 gives no samples.
             If samples.Count >= sampleLimit Then Exit For
-            samples.Add(New SilaWhatsAppBatchPreviewRecipient(row.Name, row.RecipientE164))
+            samples.Add(New VelratoWhatsAppBatchPreviewRecipient(row.Name, row.RecipientE164))
         Next
 
         Return New VelratoWhatsAppBatchPreviewModel(
@@ -742,11 +742,11 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
         End If
         If sampleLimit < 0 Then Throw New ArgumentOutOfRangeException(NameOf(sampleLimit))
 
-        Dim samples As New List(Of SilaWhatsAppBatchPreviewRecipient)()
+        Dim samples As New List(Of VelratoWhatsAppBatchPreviewRecipient)()
         For Each row In If(rows, Enumerable.Empty(Of VelratoWhatsAppImportRow)())
             If row Is Nothing OrElse Not row.Selected OrElse Not row.IsEligible Then Continue For
             If samples.Count >= sampleLimit Then Exit For
-            samples.Add(New SilaWhatsAppBatchPreviewRecipient(row.Name, row.RecipientE164))
+            samples.Add(New VelratoWhatsAppBatchPreviewRecipient(row.Name, row.RecipientE164))
         Next
 
         Return New VelratoWhatsAppBatchPreviewModel(
@@ -821,7 +821,7 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
             Return "WA_ATTACHMENT_KIND_NOT_ALLOWED"
         End If
         ' An empty result means valid; a Nothing from the policy is read as valid too.
-        Return If(SilaWhatsAppAttachmentPolicy.ValidateMetadata(attachment), String.Empty)
+        Return If(VelratoWhatsAppAttachmentPolicy.ValidateMetadata(attachment), String.Empty)
     End Function
 
     Public Shared Function BuildAttachment(
@@ -844,7 +844,7 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
         ' attachment built here.
         attachment.SizeBytes = content.Length
         attachment.ActualSizeBytes = content.Length
-        Dim problem = SilaWhatsAppAttachmentPolicy.ValidateMetadata(attachment)
+        Dim problem = VelratoWhatsAppAttachmentPolicy.ValidateMetadata(attachment)
         If Not String.IsNullOrWhiteSpace(problem) Then Throw New InvalidOperationException(problem)
         Return attachment
     End Function

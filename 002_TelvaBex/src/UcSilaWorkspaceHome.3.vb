@@ -488,7 +488,7 @@ Partial Public Class UcSilaWorkspaceHome
         RefreshMyDayFoldChoice()
         _myDayFoldChoice = folded
         If remember AndAlso Not String.IsNullOrEmpty(_myDayFoldKey) Then
-            SilaWorkspaceHomeMyDayState.Save(_myDayFoldKey, folded)
+            VelratoWorkspaceHomeMyDayState.Save(_myDayFoldKey, folded)
         End If
 
         LayoutMyDayCard()
@@ -500,7 +500,7 @@ Partial Public Class UcSilaWorkspaceHome
         If LicenseManager.UsageMode <> LicenseUsageMode.Designtime Then
             Try
                 Dim session As VelratoSessionContext = VelratoSessionContext.Current
-                nextKey = SilaWorkspaceHomeMyDayState.BuildKey(session.ServerName, session.DatabaseName, session.UserNumber)
+                nextKey = VelratoWorkspaceHomeMyDayState.BuildKey(session.ServerName, session.DatabaseName, session.UserNumber)
             Catch ex As Exception
                 nextKey = String.Empty
             End Try
@@ -515,7 +515,7 @@ Partial Public Class UcSilaWorkspaceHome
         Dim firstLookup As Boolean = _myDayFoldKey Is Nothing
         _myDayFoldKey = nextKey
         If nextKey.Length > 0 Then
-            _myDayFoldChoice = SilaWorkspaceHomeMyDayState.Load(nextKey)
+            _myDayFoldChoice = VelratoWorkspaceHomeMyDayState.Load(nextKey)
         ElseIf Not firstLookup Then
             _myDayFoldChoice = Nothing
         End If

@@ -83,7 +83,7 @@ Public Class UcWorkspaceModuleDashboard
 
     Private Sub ApplyMetricStripLayout()
         ' The items are passed in slot order, matching the card arrays used in BindMetrics.
-        SilaWorkspaceMetricStripLayoutPolicy.Apply(
+        VelratoWorkspaceMetricStripLayoutPolicy.Apply(
             kpiTable,
             kpiFlowGroup,
             {layoutMetric1, layoutMetric2, layoutMetric3, layoutMetric4, layoutMetric5, layoutMetric6})

@@ -334,7 +334,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             ' computed.
             If capture Is Nothing Then
                 Dim authority = VelratoAiArtifactAuthority.Capture(connectionString, user.UserNo, user.Dims.SessionID)
-                Dim nativeStatement As VelratoWebNativeStatement = Nothing,
+                Dim nativeStatement As SilaWebNativeStatement = Nothing,
                     amount As Decimal,
                     currency = ""
                 If isClaim AndAlso Not statement Then
