@@ -489,7 +489,7 @@ Public Class FrmAdmissionBoard
             SetUserHistory(0, 0, "طباعة لوحة الإيواء", "طباعة " & docCaption & " عند الساعة: " & Now & " ")
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmAdmissionBoard.PrintClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmAdmissionBoard.PrintClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 

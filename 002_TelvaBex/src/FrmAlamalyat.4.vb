@@ -255,7 +255,7 @@ Partial Public Class FrmAlamalyat
                 ' Stops at the first row with an error. Later doctors are not posted and no
                 ' balances are refreshed.
                 If Trim(ERR) <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure(
+                    FrmVelratoErrorDetails.ShowOpaqueFailure(
                         "تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
                         "خطأ في حفظ القيد المالي" & vbCrLf & ERR,
                         "FrmAlamalyat.save_qaid",
@@ -312,7 +312,7 @@ Partial Public Class FrmAlamalyat
 
         Catch ex As Exception
             ' Entries already written before the exception stay in place.
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmAlamalyat.save_qaid", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmAlamalyat.save_qaid", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 

@@ -45,7 +45,7 @@ Partial Public Class FrmAlamalyat
                 StatusLabel.Text = "العملية رقم " & OBJ.ToDec(AmalyaNo.Text) & " للمريض «" & SickName.Text.Trim() & "»؛ عدّل ثم «تخزين» (F10)."
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmAlamalyat.AmalyaNo_KeyDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmAlamalyat.AmalyaNo_KeyDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 
@@ -110,7 +110,7 @@ Partial Public Class FrmAlamalyat
                 Exit Sub
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmAlamalyat.SickNo_KeyDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmAlamalyat.SickNo_KeyDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
     Private Sub EnterNo_DoubleClick(sender As Object, e As EventArgs) Handles EnterNo.DoubleClick
@@ -143,7 +143,7 @@ Partial Public Class FrmAlamalyat
                 StatusLabel.Text = "ملف الدخول رقم " & OBJ.ToDec(EnterNo.Text) & " للمريض «" & SickName.Text.Trim() & "»: اختر القسم والعملية وقيمتها ثم الأطباء."
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmAlamalyat.EnterNo_KeyDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmAlamalyat.EnterNo_KeyDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 

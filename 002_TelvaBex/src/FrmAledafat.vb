@@ -36,7 +36,7 @@ Public Class FrmAledafat
         Else
             ERR = OBJ.SqlCommand("UPDATE TblFatoraHaraka SET  Sum=CurrSar*FatoraKmia WHERE IDNumber=" & TempFatoraIDNumber, False)
         End If
-        If ERR.Trim <> "" Then FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في تعديل الكمية" & vbNewLine & ERR.Trim, "FrmAledafat.Btn_ok_Click", Me, MessageBoxIcon.Error)
+        If ERR.Trim <> "" Then FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في تعديل الكمية" & vbNewLine & ERR.Trim, "FrmAledafat.Btn_ok_Click", Me, MessageBoxIcon.Error)
         Close()
     End Sub
 
@@ -57,7 +57,7 @@ Public Class FrmAledafat
         ' Sar must be restored before the next statement, which computes Sum from it.
         ERR &= OBJ.SqlCommand("UPDATE TblFatoraHaraka SET  Sar=" & OBJ.ToDec(TempItemSar, Nothing) & " WHERE IDNumber=" & TempFatoraIDNumber, False)
         ERR &= OBJ.SqlCommand("UPDATE TblFatoraHaraka SET  Sum=Sar*FatoraKmia WHERE IDNumber=" & TempFatoraIDNumber, False)
-        If ERR.Trim <> "" Then FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في تعديل الكمية" & vbNewLine & ERR.Trim, "FrmAledafat.DelTxtAledafat", Me, MessageBoxIcon.Error)
+        If ERR.Trim <> "" Then FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في تعديل الكمية" & vbNewLine & ERR.Trim, "FrmAledafat.DelTxtAledafat", Me, MessageBoxIcon.Error)
     End Sub
     Private Sub Number_Pad_Click(sender As Object, e As EventArgs) Handles Btnx.Click, Btn0.Click, BtnDel.Click, Btn1.Click, Btn2.Click, Btn3.Click, Btn4.Click, Btn5.Click, Btn6.Click, Btn7.Click, Btn8.Click, Btn9.Click
         Dim Num As DevExpress.XtraEditors.SimpleButton = TryCast(sender, DevExpress.XtraEditors.SimpleButton)
@@ -117,7 +117,7 @@ Public Class FrmAledafat
             ' applies to one extra only.
             TempKmia = 0
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmAledafat.GridView1_RowClick", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmAledafat.GridView1_RowClick", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
     Private Sub GridView1_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles GridView1.MouseWheel

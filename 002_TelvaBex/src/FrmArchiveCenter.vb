@@ -98,7 +98,7 @@ Partial Public Class FrmArchiveCenter
         ' Errors arriving after close are dropped, so neither the label nor the dialog is touched.
         If closed Then Return
         StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-        FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmArchiveCenter.ErrorMessage", Me, ex.Message, MessageBoxIcon.Asterisk, "")
+        FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmArchiveCenter.ErrorMessage", Me, ex.Message, MessageBoxIcon.Asterisk, "")
     End Sub
 
     Private Sub AddBranchPlaceholder(node As TreeListNode)

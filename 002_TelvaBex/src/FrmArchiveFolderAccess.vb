@@ -44,7 +44,7 @@ Partial Public Class FrmArchiveFolderAccess
       store.SaveFolder(folder, FolderName.Text, InheritAccess.Checked, rights)
       DialogResult = DialogResult.OK : Close()
     Catch ex As Exception
-      FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmArchiveFolderAccess.SaveClicked", Me, ex.Message, System.Windows.Forms.MessageBoxIcon.Error, "")
+      FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmArchiveFolderAccess.SaveClicked", Me, ex.Message, System.Windows.Forms.MessageBoxIcon.Error, "")
     End Try
   End Sub
 
@@ -55,7 +55,7 @@ Partial Public Class FrmArchiveFolderAccess
       store.DeleteFolder(folder)
       DialogResult = DialogResult.OK : Close()
     Catch ex As Exception
-      FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmArchiveFolderAccess.DeleteClicked", Me, ex.Message, System.Windows.Forms.MessageBoxIcon.Error, "")
+      FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmArchiveFolderAccess.DeleteClicked", Me, ex.Message, System.Windows.Forms.MessageBoxIcon.Error, "")
     End Try
   End Sub
 End Class

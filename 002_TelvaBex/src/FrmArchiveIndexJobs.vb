@@ -31,7 +31,7 @@ Partial Public Class FrmArchiveIndexJobs
       End If
       Reload()
     Catch ex As Exception
-      FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmArchiveIndexJobs.ActionClicked", Me, ex.Message, System.Windows.Forms.MessageBoxIcon.Error, "")
+      FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmArchiveIndexJobs.ActionClicked", Me, ex.Message, System.Windows.Forms.MessageBoxIcon.Error, "")
     End Try
   End Sub
 End Class

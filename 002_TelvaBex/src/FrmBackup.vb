@@ -318,7 +318,7 @@ Public Class FrmBackup
             Try
                 _currentUserRestoreAuthorization.AssertContextAndPermission(builder.ConnectionString, My.Settings.Company_db)
             Catch ex As UnauthorizedAccessException
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBackup.btn_Restore_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBackup.btn_Restore_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
                 Return
             End Try
         End If
@@ -528,7 +528,7 @@ Public Class FrmBackup
             DevExpress.XtraEditors.XtraMessageBox.Show("تم النسخ الإحتياطي للسكربت بنجاح", "النسخ الإحتياطي", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Process.Start(Application.StartupPath & "\DATA\")
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBackup.BtnScript_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBackup.BtnScript_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         Finally
             Try
                 DevExpress.XtraSplashScreen.SplashScreenManager.CloseDefaultWaitForm()

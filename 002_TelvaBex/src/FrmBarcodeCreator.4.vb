@@ -219,7 +219,7 @@ Partial Public Class FrmBarcodeCreator
             ' print.
             _hozmaPackage = Nothing
             SetHozmaPrintButtonsEnabled(False)
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBarcodeCreator.LoadHozmaModeAsync", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBarcodeCreator.LoadHozmaModeAsync", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Function
 

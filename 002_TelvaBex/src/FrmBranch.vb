@@ -141,7 +141,7 @@ Public Class FrmBranch
                 NewBranch()
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranch.BranchFormShown", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranch.BranchFormShown", Me, ex.Message, MessageBoxIcon.Warning, "")
             Me.Close()
         End Try
     End Sub
@@ -355,7 +355,7 @@ Public Class FrmBranch
             End If
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranch.SaveBranchClick", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranch.SaveBranchClick", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 
@@ -385,7 +385,7 @@ Public Class FrmBranch
             StatusLabel.Text = "حُذف الفرع «" & deletedName & "»."
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranch.DeleteBranchClick", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranch.DeleteBranchClick", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 
@@ -423,7 +423,7 @@ Public Class FrmBranch
             SetUserHistory(0, 0, "طباعة الفروع", "طباعة سجل الفروع عند الساعة: " & Now() & " ")
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranch.PrintBranchesClick", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranch.PrintBranchesClick", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 
@@ -655,7 +655,7 @@ Public Class FrmBranch
             ' If the copy fails, the path is cleared so the field never names a file that did not
             ' reach rsc.
             BranchLogoPath.Text = ""
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranch.LogoButtonClick", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranch.LogoButtonClick", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 

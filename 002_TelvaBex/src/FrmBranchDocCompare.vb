@@ -200,7 +200,7 @@ Public Class FrmBranchDocCompare
         If TestAsk IsNot Nothing Then
             Return TestAsk(question)
         End If
-        Return SilaOfflineDialogs.AskOne(Me, "قارن النسختين", question, "متابعة", "رجوع", False, SilaOfflineDialogs.DialogIcon.Warning)
+        Return VelratoOfflineDialogs.AskOne(Me, "قارن النسختين", question, "متابعة", "رجوع", False, VelratoOfflineDialogs.DialogIcon.Warning)
     End Function
 
     ''' <summary>The apply question names what happens to the document in the company.</summary>

@@ -113,7 +113,7 @@ Public Class FrmBranchMigrate
             PreviewGrid.DataSource = SilaBranchReportsService.NewPreviewTable()
             ShowLastRun()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranchMigrate.MigrateLoad", Me, ex.Message, MessageBoxIcon.Exclamation)
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranchMigrate.MigrateLoad", Me, ex.Message, MessageBoxIcon.Exclamation)
             ' Close is posted instead of called directly, so it runs after the Load handler has
             ' returned.
             BeginInvoke(New System.Windows.Forms.MethodInvoker(AddressOf Me.Close))
@@ -198,7 +198,7 @@ Public Class FrmBranchMigrate
             RunPreview()
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranchMigrate.PreviewClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranchMigrate.PreviewClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         Finally
             Me.Cursor = Cursors.Default
         End Try
@@ -275,7 +275,7 @@ Public Class FrmBranchMigrate
             StatusLabel.Text = "تم: كُتب الفرع على " & result.RowsAffected.ToString("#,##0", CultureInfo.InvariantCulture) & " صفًا (العملية " & result.RunID.ToString(CultureInfo.InvariantCulture) & "). النسخة الاحتياطية: " & result.BackupPath
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranchMigrate.ExecuteClick", Me, "لم يُنسخ شيء: " & ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranchMigrate.ExecuteClick", Me, "لم يُنسخ شيء: " & ex.Message, MessageBoxIcon.Exclamation, "")
         Finally
             Me.Cursor = Cursors.Default
         End Try
@@ -308,7 +308,7 @@ Public Class FrmBranchMigrate
             StatusLabel.Text = "تم التراجع: عاد " & restored.ToString("#,##0", CultureInfo.InvariantCulture) & " صفًا بلا فرع."
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranchMigrate.UndoClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranchMigrate.UndoClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         Finally
             Me.Cursor = Cursors.Default
         End Try

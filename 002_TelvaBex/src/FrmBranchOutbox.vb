@@ -652,17 +652,17 @@ Public Class FrmBranchOutbox
             Return
         End If
         If Not MayAcceptCompanyVersion() Then
-            SilaOfflineDialogs.NoticeOne(Me, Caption,
+            VelratoOfflineDialogs.NoticeOne(Me, Caption,
                                          "اعتماد نسخة الشركة يحتاج دخول مسؤول النظام أو صلاحية إدارة الصلاحيات.",
-                                         SilaOfflineDialogs.DialogIcon.Warning)
+                                         VelratoOfflineDialogs.DialogIcon.Warning)
             Return
         End If
         Dim confirm = If(ConfirmReleaseOverride IsNot Nothing,
                          ConfirmReleaseOverride.Invoke(row),
-                         SilaOfflineDialogs.AskOne(Me, Caption,
+                         VelratoOfflineDialogs.AskOne(Me, Caption,
                                                    "ما تغيّر في هذا المستند هنا لن يصل إلى الشركة، ويبقى ما عندها هو المعتمد. متابعة؟",
                                                    "متابعة", "رجوع", False,
-                                                   SilaOfflineDialogs.DialogIcon.Warning))
+                                                   VelratoOfflineDialogs.DialogIcon.Warning))
         If Not confirm Then Return
 
         Dim work As Task(Of String)

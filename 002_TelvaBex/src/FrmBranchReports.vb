@@ -47,7 +47,7 @@ Public Class FrmBranchReports
                 BeginInvoke(New Windows.Forms.MethodInvoker(Sub() SearchClick(Me, EventArgs.Empty)))
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranchReports.ReportsLoad", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranchReports.ReportsLoad", Me, ex.Message, MessageBoxIcon.Warning, "")
             ' Closing is queued rather than done inside Load; any failed check (schema,
             ' permission, branches active) ends the form.
             BeginInvoke(New Windows.Forms.MethodInvoker(AddressOf Me.Close))
@@ -128,7 +128,7 @@ Public Class FrmBranchReports
             TelvaBexModule.SetUserHistory(0, 0, "عرض تقرير", "عرض [ " & Me.Text & " - " & Tabs.SelectedTabPage.Text & " ]  عند الساعة: " & CStr(Now) & " ")
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranchReports.SearchClick", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmBranchReports.SearchClick", Me, ex.Message, MessageBoxIcon.Warning, "")
         Finally
             Cursor = Cursors.Default
         End Try

@@ -171,11 +171,11 @@ Partial Public Class FrmBranchServerSetup
             End If
         End If
 
-        If Not SilaOfflineDialogs.AskOne(Me, Caption,
+        If Not VelratoOfflineDialogs.AskOne(Me, Caption,
                                          If(installerPath <> String.Empty,
                                             "سيُثبَّت SQL Server من الملف ويُجهَّز هذا الجهاز ليحمل النسخة المحلية للفرع. قد يستغرق ذلك عدة دقائق، ويطلب ويندوز إذن المسؤول مرة واحدة.",
                                             "سيُفعَّل ما ينقص هذا الجهاز وتُعاد تشغيل خدمة قاعدة البيانات، فأغلق البرنامج على الأجهزة التي تعمل عليه الآن. يطلب ويندوز إذن المسؤول مرة واحدة."),
-                                         "متابعة", "رجوع", False, SilaOfflineDialogs.DialogIcon.Warning) Then
+                                         "متابعة", "رجوع", False, VelratoOfflineDialogs.DialogIcon.Warning) Then
             Say("لم يتغير شيء في هذا الجهاز.")
             Return
         End If

@@ -52,9 +52,9 @@ Partial Public Class FrmBranchServerSetup
         If seeded AndAlso row IsNot Nothing AndAlso (row.BranchID <> CInt(branch.Id) OrElse ExistingCopyVerdict = SilaBranchBinding.Verdict.Other) Then
             ' An old copy of another branch or company: back it up, remove it, then seed anew.
             Dim kind = If(ExistingCopyVerdict = SilaBranchBinding.Verdict.Other, "نسخة قديمة لا تخص هذه الشركة", "نسخة قديمة للفرع «" & row.BranchName & "»")
-            If Not SilaOfflineDialogs.AskOne(Me, Caption,
+            If Not VelratoOfflineDialogs.AskOne(Me, Caption,
                     "على هذا الجهاز " & kind & ". تُحفظ نسخة احتياطية منها، ثم تُستبدل بنسخة جديدة للفرع «" & branch.Text & "».",
-                    "استبدلها", "إلغاء", False, SilaOfflineDialogs.DialogIcon.Warning) Then
+                    "استبدلها", "إلغاء", False, VelratoOfflineDialogs.DialogIcon.Warning) Then
                 Say("لم يتغير شيء.") : Return
             End If
             Dim oldReset = ResetOptions(companyDatabase)

@@ -32,9 +32,9 @@ Partial Public Class FrmBranchServerSetup
             Return
         End If
 
-        If Not SilaOfflineDialogs.AskOne(Me, Caption,
+        If Not VelratoOfflineDialogs.AskOne(Me, Caption,
             "سيتوقف العمل دون اتصال لهذا الفرع: يُحذف تسجيله من الشركة ويُزال ملف هذا الجهاز، فلا تجده أجهزة الفرع بعد الآن. تبقى قاعدة النسخة المحلية على القرص دون حذف.",
-            "متابعة", "رجوع", False, SilaOfflineDialogs.DialogIcon.Warning) Then
+            "متابعة", "رجوع", False, VelratoOfflineDialogs.DialogIcon.Warning) Then
             Say("لم يتغير شيء.")
             Return
         End If
@@ -109,9 +109,9 @@ Partial Public Class FrmBranchServerSetup
             Say("لا شيء من تجهيز العمل دون اتصال على هذا الجهاز.")
             Return
         End If
-        If Not SilaOfflineDialogs.AskOne(Me, Caption,
+        If Not VelratoOfflineDialogs.AskOne(Me, Caption,
             "سيُزال تجهيز العمل دون اتصال من هذا الجهاز كله. تُحفظ نسخة احتياطية أولًا في: " & opts.BackupFolder,
-            "نظّف", "إلغاء", False, SilaOfflineDialogs.DialogIcon.Warning) Then
+            "نظّف", "إلغاء", False, VelratoOfflineDialogs.DialogIcon.Warning) Then
             Say("لم يتغير شيء.")
             Return
         End If

@@ -424,7 +424,7 @@ Partial Public Class FrmBranchSetupWizard
             XtraMessageBox.Show(Me, ex.Message, "تهيئة الفرع", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             BtnExecute.Enabled = True
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذرت تهيئة الفرع ولم يُنشأ منه شيء. تحقق من البيانات ثم أعد المحاولة.",
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذرت تهيئة الفرع ولم يُنشأ منه شيء. تحقق من البيانات ثم أعد المحاولة.",
                                                         ex, "FrmBranchSetupWizard.BtnExecute_Click", Me, ex.Message,
                                                         MessageBoxIcon.Exclamation, "")
             BtnExecute.Enabled = True
@@ -534,7 +534,7 @@ Partial Public Class FrmBranchSetupWizard
                                 MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return ""
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر ترتيب دفاتر الفروع ولم يتغير شيء. أعد المحاولة.", ex,
                 "FrmBranchSetupWizard.ArrangeMainBranchBooks", owner, ex.Message,
                 MessageBoxIcon.Exclamation, "")

@@ -27,9 +27,9 @@ Partial Public Class FrmChoseCombany
             ' A direct open that cannot reach the copy is refused with Waiting. It never falls
             ' back to the server.
             If Not direct.CopyReachable Then
-                SilaOfflineDialogs.NoticeOne(Me, "العمل على الفرع",
+                VelratoOfflineDialogs.NoticeOne(Me, "العمل على الفرع",
                     "تعذر الوصول إلى نسخة الفرع. شغّل جهاز الفرع ثم أعد المحاولة، أو أوقف «العمل على نسخة الفرع دائمًا» من «صندوق الفرع».",
-                    SilaOfflineDialogs.DialogIcon.Warning)
+                    VelratoOfflineDialogs.DialogIcon.Warning)
                 Return BranchOpenOutcome.Waiting
             End If
         Else
@@ -47,9 +47,9 @@ Partial Public Class FrmChoseCombany
         ' No identity resolves, so the copy cannot be opened until this device opens the company
         ' online once.
         If SilaBranchStartupIdentity.Resolve(profile, onlineRegistryConnection, database, False) Is Nothing Then
-            SilaOfflineDialogs.NoticeOne(Me, "العودة إلى العمل المتصل",
+            VelratoOfflineDialogs.NoticeOne(Me, "العودة إلى العمل المتصل",
                 "هذا الجهاز لم يفتح الشركة والاتصال متاح بعد آخر تحديث. انتظر عودة الاتصال وافتح الشركة مرة واحدة، وبعدها يكمل العمل على الفرع عند أي انقطاع.",
-                SilaOfflineDialogs.DialogIcon.Information)
+                VelratoOfflineDialogs.DialogIcon.Information)
             Return BranchOpenOutcome.Waiting
         End If
 
@@ -58,9 +58,9 @@ Partial Public Class FrmChoseCombany
         Dim bindingVerdict = Await Task.Run(Function() SilaBranchBinding.Inspect(bindingProfile))
         ' Only Other refuses. Every other verdict continues to the local open.
         If bindingVerdict = SilaBranchBinding.Verdict.Other Then
-            SilaOfflineDialogs.NoticeOne(Me, "العودة إلى العمل المتصل",
+            VelratoOfflineDialogs.NoticeOne(Me, "العودة إلى العمل المتصل",
                 "نسخة الفرع على هذا الجهاز لا تخص هذه الشركة، فلن نفتحها. انتظر عودة الاتصال ثم أعد «تجهيز العمل دون اتصال».",
-                SilaOfflineDialogs.DialogIcon.Warning)
+                VelratoOfflineDialogs.DialogIcon.Warning)
             Return BranchOpenOutcome.Waiting
         End If
         ' Only an offered fallback asks the user. A direct profile opens without confirmation.
@@ -154,7 +154,7 @@ Partial Public Class FrmChoseCombany
             End If
         Catch ex As Exception
             If Not IsDisposed Then
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر تحديث الشركات. تحقق من الاتصال ثم أعد المحاولة.", ex, "FrmChoseCombany.RefreshCompanies", Me, "تعذر تحديث الشركات", MessageBoxIcon.Asterisk, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر تحديث الشركات. تحقق من الاتصال ثم أعد المحاولة.", ex, "FrmChoseCombany.RefreshCompanies", Me, "تعذر تحديث الشركات", MessageBoxIcon.Asterisk, "")
             End If
         Finally
             ' Runs even on the early Exit Sub above, so the flag and button never stay stuck.

@@ -59,7 +59,7 @@ Public Class FrmCompany
             Dim ParentTreeDr As DataRow = PDT.Rows(0)
             ERR = OBJ.AddNewRowByTableName("TblCompany", Me, False, Nothing)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmCompany.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmCompany.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
             Else
                 ' The stored number is re-read as the table maximum after the insert and replaces
                 ' the number proposed when the form was reset.
@@ -158,7 +158,7 @@ Public Class FrmCompany
                     ERR &= "تم إلغاء حفظ السجل, رقم حـسـاب غير صالح"
                 End If
                 If ERR.Trim <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ بعض السجلات" & vbNewLine & ERR.Trim, "FrmCompany.BtnSave_Click", Me, MessageBoxIcon.Error)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ بعض السجلات" & vbNewLine & ERR.Trim, "FrmCompany.BtnSave_Click", Me, MessageBoxIcon.Error)
                 Else
                     ' The new account is taken as the highest TreeID under this parent and then
                     ' linked to the company row.
@@ -177,7 +177,7 @@ Public Class FrmCompany
             End If
             ERR = OBJ.UpdateRowByTableName("TblCompany", "ComNo", OBJ.ToDec(ComNo.Text), Me, False, False, Nothing)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmCompany.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmCompany.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
             Else
                 Dim Doon As String
                 Doon = "UPDATE TblCompany SET EditUser=" & User & ", EditDate='" & Format(Now, "yyyy-MM-dd") & "', EditTime='" & Format(Now, "HH:mm:ss") & "' WHERE ComNo=" & OBJ.ToDec(ComNo.Text)
@@ -188,7 +188,7 @@ Public Class FrmCompany
             ' survive in the SQL text.
             ERR = OBJ.SqlCommand("UPDATE TblTree SET TreeName=N'" & ComName.Text.Trim.Replace("'", "''") & "' WHERE TreeID=" & OBJ.ToDec(TreeID.Text), False)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmCompany.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmCompany.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
             End If
         End If
         ' The form resets after every path that reaches here, including failed saves.
@@ -212,7 +212,7 @@ Public Class FrmCompany
             Doon = "UPDATE TblCompany SET Del=1, DeleteUser=" & User & ", DeleteDate='" & Format(Now, "yyyy-MM-dd") & "', DeleteTime='" & Format(Now, "HH:mm:ss") & "' WHERE ComNo=" & OBJ.ToDec(ComNo.Text)
             ERR = OBJ.SqlCommand(Doon, False)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmCompany.BtnDelete_Click", Me, MessageBoxIcon.Exclamation)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmCompany.BtnDelete_Click", Me, MessageBoxIcon.Exclamation)
             Else
                 SetUserHistory(0, OBJ.ToDec(ComNo.Text), "حذف شركة تأمين", "حذف شركة تأمين [ " & OBJ.ToDec(ComNo.Text) & " - " & ComName.Text.Trim & " ]  عند الساعة: " & Now & " ")
             End If
@@ -270,7 +270,7 @@ Public Class FrmCompany
             End If
             OBJ.GetDataRowByQuery("SELECT * FROM TblCompany WHERE ComNo=" & GridView1.GetFocusedRowCellValue(G_com_no) & " AND ISNULL(Del,0)<>1", Me)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmCompany.GridView_DoubleClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmCompany.GridView_DoubleClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
     ''' <summary>

@@ -59,7 +59,7 @@ Public Class FrmCompanyCard
         ERR = OBJ.UpdateRowByQuery("SELECT * FROM TblSick WHERE SickNo=" & OBJ.ToDec(SickNo.Text) & " AND ISNULL(Del,0)<>1", Me)
         ' A non-empty ERR means the update failed, so the form stays open and nothing is logged.
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmCompanyCard.BtnSave_Click", Me, Windows.Forms.MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmCompanyCard.BtnSave_Click", Me, Windows.Forms.MessageBoxIcon.Warning)
             Exit Sub
         End If
         Me.Close()
@@ -74,7 +74,7 @@ Public Class FrmCompanyCard
             ch_company.Checked = False
             ERR = OBJ.UpdateRowByQuery("SELECT * FROM TblSick WHERE SickNo=" & OBJ.ToDec(SickNo.Text) & " AND ISNULL(Del,0)<>1", Me)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmCompanyCard.BtnDelete_Click", Me, Windows.Forms.MessageBoxIcon.Warning)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmCompanyCard.BtnDelete_Click", Me, Windows.Forms.MessageBoxIcon.Warning)
                 Exit Sub
             End If
             Me.Close()
@@ -230,7 +230,7 @@ Public Class FrmCompanyCard
                 OBJ.GetDataRowByQuery(Query, Me)
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmCompanyCard.SickNo_KeyDown", Me, ex.Message, Windows.Forms.MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmCompanyCard.SickNo_KeyDown", Me, ex.Message, Windows.Forms.MessageBoxIcon.Warning, "")
         End Try
     End Sub
 

@@ -64,7 +64,7 @@ Public Class FrmCrmCollectionReminder
             Me.Close()
         Catch ex As Exception
             Me.StatusLabel.Text = ex.Message
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                 ex,
                 "FrmCrmCollectionReminder",

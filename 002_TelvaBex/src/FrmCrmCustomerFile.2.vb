@@ -206,7 +206,7 @@ Partial Public Class FrmCrmCustomerFile
             action()
         Catch ex As Exception
             StatusLabel.Text = ex.Message
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmCrmCustomerFile", Me, ex.Message, MessageBoxIcon.Hand, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmCrmCustomerFile", Me, ex.Message, MessageBoxIcon.Hand, "")
         End Try
     End Sub
 

@@ -28,7 +28,7 @@ Partial Public Class FrmCrmCustomerFile
         Catch ex As Exception
             If IsDisposed Then Return
             StatusLabel.Text = ex.Message
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmCrmCustomerFile", Me, ex.Message, MessageBoxIcon.Hand, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmCrmCustomerFile", Me, ex.Message, MessageBoxIcon.Hand, "")
         Finally
             ' Set on failure too, so the first load counts as done either way.
             firstLoadDone = True

@@ -79,7 +79,7 @@ Partial Public Class FrmCrmCustomerFile
         ' Keeps the archive button caption in step with the attachment count.
         AddHandler Attachments.CountChanged,
             Sub(count As Integer)
-                BtnArchive.Text = VelratoArchiveLauncher.CaptionWithCount(count)
+                BtnArchive.Text = SilaArchiveLauncher.CaptionWithCount(count)
             End Sub
 
         ' Loading starts from Shown rather than from the constructor. By then the object

@@ -155,7 +155,7 @@ Partial Public Class FrmCrmEditor : Inherits DevExpress.XtraEditors.XtraForm
         Try
             action()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmCrmEditor.Run", Me, ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmCrmEditor.Run", Me, ex.Message, MessageBoxIcon.Error, "")
         End Try
     End Sub
 

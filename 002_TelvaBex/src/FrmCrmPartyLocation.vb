@@ -40,7 +40,7 @@ Public Class FrmCrmPartyLocation
             Close()
         Catch ex As Exception
             StatusLabel.Text = ex.Message
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                 ex, "FrmCrmPartyLocation", Me, ex.Message, MessageBoxIcon.Error, "")
         End Try

@@ -40,7 +40,7 @@ Partial Public Class FrmCrmSettings
             StatusLabel.Text = ex.Message
         Catch ex As Exception
             StatusLabel.Text = ex.Message
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                 ex,
                 "FrmCrmSettings",

@@ -289,7 +289,7 @@ Partial Public Class FrmCurrencyEsal
             Return True
         Catch ex As Exception
             pending = snap
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmCurrencyEsal.ResolvePendingSide", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmCurrencyEsal.ResolvePendingSide", Me, ex.Message, MessageBoxIcon.Warning, "")
             Return False
         End Try
     End Function

@@ -244,7 +244,7 @@ Partial Public Class FrmCurrencyEsal
         If DesNo = 0 Then
             Exit Sub
         End If
-        VelratoArchiveLauncher.Open(
+        SilaArchiveLauncher.Open(
             Me,
             OBJ.ToDec(DocumentType.Text, Nothing),
             DesNo,

@@ -160,9 +160,9 @@ Partial Public Class FrmCurrencyEsal
         If GridView1.RowCount = 0 Or e.RowHandle < 0 Then Exit Sub
         ' A negative balance is tinted light green and a positive one light coral, both at alpha
         ' 150. Zero sets BackColor2 to BackColor, so no gradient shows.
-        If SilaNumberDisplayHooks.ReceiptLegacyValue(GridView1, e.RowHandle, Function(v) OBJ.ToDec(v, Nothing)) < 0 Then
+        If VelratoNumberDisplayHooks.ReceiptLegacyValue(GridView1, e.RowHandle, Function(v) OBJ.ToDec(v, Nothing)) < 0 Then
             e.Appearance.BackColor2 = Color.FromArgb(150, Color.LightGreen)
-        ElseIf SilaNumberDisplayHooks.ReceiptLegacyValue(GridView1, e.RowHandle, Function(v) OBJ.ToDec(v, Nothing)) > 0 Then
+        ElseIf VelratoNumberDisplayHooks.ReceiptLegacyValue(GridView1, e.RowHandle, Function(v) OBJ.ToDec(v, Nothing)) > 0 Then
             e.Appearance.BackColor2 = Color.FromArgb(150, Color.LightCoral)
         Else
             e.Appearance.BackColor2 = e.Appearance.BackColor
@@ -171,9 +171,9 @@ Partial Public Class FrmCurrencyEsal
 
     Private Sub GridView2_RowStyle(sender As Object, e As DevExpress.XtraGrid.Views.Grid.RowStyleEventArgs) Handles GridView2.RowStyle
         If GridView2.RowCount = 0 Or e.RowHandle < 0 Then Exit Sub
-        If SilaNumberDisplayHooks.ReceiptLegacyValue(GridView2, e.RowHandle, Function(v) OBJ.ToDec(v, Nothing)) < 0 Then
+        If VelratoNumberDisplayHooks.ReceiptLegacyValue(GridView2, e.RowHandle, Function(v) OBJ.ToDec(v, Nothing)) < 0 Then
             e.Appearance.BackColor2 = Color.FromArgb(150, Color.LightGreen)
-        ElseIf SilaNumberDisplayHooks.ReceiptLegacyValue(GridView2, e.RowHandle, Function(v) OBJ.ToDec(v, Nothing)) > 0 Then
+        ElseIf VelratoNumberDisplayHooks.ReceiptLegacyValue(GridView2, e.RowHandle, Function(v) OBJ.ToDec(v, Nothing)) > 0 Then
             e.Appearance.BackColor2 = Color.FromArgb(150, Color.LightCoral)
         Else
             e.Appearance.BackColor2 = e.Appearance.BackColor

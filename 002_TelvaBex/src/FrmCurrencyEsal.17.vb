@@ -167,7 +167,7 @@ Partial Public Class FrmCurrencyEsal
             ' same short name is used in the title and in the amount in words.
             Dim cur As String = If(FormType_Number = 19, CurrName_ma.Text.Split("-")(0).Trim, CurrName_da.Text.Split("-")(0).Trim)
             Dim Amount As Object = If(FormType_Number = 19, OBJ.ToDec(CurrEsalAlQema_ma.Text, Nothing), OBJ.ToDec(CurrEsalAlQema_da.Text, Nothing))
-            rep.Parameters("CharTotal").Value = SilaNumberDisplayHooks.AmountWords(printNumberFormat, Amount, cur, "جزء", Function(v, c, p) OBJ.NumericStrings(v, c, p))
+            rep.Parameters("CharTotal").Value = VelratoNumberDisplayHooks.AmountWords(printNumberFormat, Amount, cur, "جزء", Function(v, c, p) OBJ.NumericStrings(v, c, p))
 
             rep.Parameters("Sig").Value = "اسم المستلم والتوقيع"
 
@@ -245,8 +245,8 @@ Partial Public Class FrmCurrencyEsal
                 If IsNothing(e) OrElse e.Button = MouseButtons.Left Then
                     rep.PrintingSystem.ShowPrintStatusDialog = False
                     rep.PrintingSystem.ShowMarginsWarning = False
-                    SilaNumberDisplayHooks.PrepareBound(rep)
-                    SilaDocumentStateMark.ApplyToReport(rep, Me)
+                    VelratoNumberDisplayHooks.PrepareBound(rep)
+                    VelratoDocumentStateMark.ApplyToReport(rep, Me)
                     rep.Print(DefaultPrinterName)
                 ElseIf e.Button = MouseButtons.Right Then
                     rep.DisplayName = LblTitel.Text + " رقـم " & EsalID.Text
@@ -261,7 +261,7 @@ Partial Public Class FrmCurrencyEsal
 
                     FrmReport.reciver_number = MobileNo.Text
 
-                    SilaDocumentStateMark.ApplyToReport(rep, Me)
+                    VelratoDocumentStateMark.ApplyToReport(rep, Me)
                     rep.CreateDocument()
                     FrmReport.docViewer.DocumentSource = rep
                     FrmReport.docViewer.Refresh()
@@ -280,7 +280,7 @@ Partial Public Class FrmCurrencyEsal
 
                 FrmReport.reciver_number = MobileNo.Text
 
-                SilaDocumentStateMark.ApplyToReport(rep, Me)
+                VelratoDocumentStateMark.ApplyToReport(rep, Me)
                 rep.CreateDocument()
                 FrmReport.docViewer.DocumentSource = rep
                 FrmReport.docViewer.Refresh()

@@ -11,7 +11,7 @@ Partial Public Class FrmCurrencyEsal
             If Not Await SilaReceiptLifecycle.ApproveBeforePrintAsync(Me, Function() QaidCostCenterID(), Function() QaidTreeCostID, Function() IsDebitPositive) Then Return
             PrintAfterShortcut()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر اعتماد الإذن وطباعته.", ex, "FrmCurrencyEsal.ApproveThenPrint", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر اعتماد الإذن وطباعته.", ex, "FrmCurrencyEsal.ApproveThenPrint", Me, "", "")
         End Try
     End Sub
 

@@ -38,7 +38,7 @@ Partial Public Class FrmCurrencyEsal
             If OBJ.CheckRecordExsist("SELECT QaidID FROM TblQaidNo WHERE QaidID=" & OBJ.ToDec(QaidID.Text)) Then
                 ERR = OBJ.UpdateRowByQuery("SELECT * FROM TblQaidNo WHERE QaidID=" & OBJ.ToDec(QaidID.Text), Me)
                 If ERR.Trim <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure(
+                    FrmVelratoErrorDetails.ShowOpaqueFailure(
                         "تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
                         "لم يتم تعديل السجل" & vbCrLf & ERR.Trim,
                         "FrmCurrencyEsal.SaveTblQaid", Me, Windows.Forms.MessageBoxIcon.Error)
@@ -62,7 +62,7 @@ Partial Public Class FrmCurrencyEsal
             ' Stops before any line is written if the header could not be added or its id was not
             ' found.
             If ERR <> "" OrElse OBJ.ToDec(QaidID.Text) = 0 Then
-                FrmSilaErrorDetails.ShowOpaqueFailure(
+                FrmVelratoErrorDetails.ShowOpaqueFailure(
                     "تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
                     "لم يتم حفظ السجل" & vbCrLf & ERR.Trim,
                     "FrmCurrencyEsal.SaveTblQaid", Me, Windows.Forms.MessageBoxIcon.Error)
@@ -71,7 +71,7 @@ Partial Public Class FrmCurrencyEsal
             ' Links the voucher to its entry.
             ERR = OBJ.SqlCommand("UPDATE TblEsal SET QaidID=" & OBJ.ToDec(QaidID.Text) & " WHERE EsalID=" & OBJ.ToDec(EsalID.Text) & "  AND DocumentType=" & DocumentType_Sheet & "")
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure(
+                FrmVelratoErrorDetails.ShowOpaqueFailure(
                     "تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
                     "لم يتم حفظ السجل" & vbCrLf & ERR.Trim,
                     "FrmCurrencyEsal.SaveTblQaid", Me, Windows.Forms.MessageBoxIcon.Error)
@@ -361,7 +361,7 @@ Partial Public Class FrmCurrencyEsal
 
         ' Any failed line write stops here, before tags, costs and balances are touched.
         If ERR.Trim <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure(
+            FrmVelratoErrorDetails.ShowOpaqueFailure(
                 "تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
                 "لم يتم حفظ السجل" & vbCrLf & ERR.Trim,
                 "FrmCurrencyEsal.SaveTblQaid", Me, Windows.Forms.MessageBoxIcon.Error)
@@ -372,7 +372,7 @@ Partial Public Class FrmCurrencyEsal
         ' failure stops the remaining steps.
         ERR = SilaDimensionTags.SyncQaidNoProject(QaidID.Text, ProjectID.Text, ProjectItemID.Text)
         If ERR.Trim <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure(
+            FrmVelratoErrorDetails.ShowOpaqueFailure(
                 "تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
                 "لم يتم حفظ السجل" & vbCrLf & ERR.Trim,
                 "FrmCurrencyEsal.SaveTblQaid", Me, Windows.Forms.MessageBoxIcon.Error)
@@ -381,7 +381,7 @@ Partial Public Class FrmCurrencyEsal
 
         ERR = SilaDimensionTags.SyncQaidBranch(QaidID.Text, 0, 0, BranchID.Text)
         If ERR.Trim <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure(
+            FrmVelratoErrorDetails.ShowOpaqueFailure(
                 "تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
                 "لم يتم حفظ السجل" & vbCrLf & ERR.Trim,
                 "FrmCurrencyEsal.SaveTblQaid", Me, Windows.Forms.MessageBoxIcon.Error)

@@ -28,15 +28,15 @@ Partial Public Class FrmCurrencyEsal
         If _numberBalanceDa IsNot Nothing Then _numberBalanceDa.Dispose()
         If _numberBalanceMa IsNot Nothing Then _numberBalanceMa.Dispose()
         Dim connString As String = OBJ.SQLconn.ConnectionString
-        _numberBalanceDa = SilaNumberDisplayHooks.AttachGrid(
+        _numberBalanceDa = VelratoNumberDisplayHooks.AttachGrid(
             Me, GridView1, connString, Function() OBJ.SQLconn.ConnectionString,
-            SilaNumberDisplayHooks.ReceiptBalanceFields(),
-            Sub(args) SilaNumberDisplayHooks.ReceiptLegacyDisplay(GridView1, args), Nothing)
-        _numberBalanceMa = SilaNumberDisplayHooks.AttachGrid(
+            VelratoNumberDisplayHooks.ReceiptBalanceFields(),
+            Sub(args) VelratoNumberDisplayHooks.ReceiptLegacyDisplay(GridView1, args), Nothing)
+        _numberBalanceMa = VelratoNumberDisplayHooks.AttachGrid(
             Me, GridView2, connString, Function() OBJ.SQLconn.ConnectionString,
-            SilaNumberDisplayHooks.ReceiptBalanceFields(),
-            Sub(args) SilaNumberDisplayHooks.ReceiptLegacyDisplay(GridView2, args), Nothing)
-        SilaDocumentStateMark.Attach(Me, GridControl1, LblTitel, DeletedDocumentLable, DonDocumentLable)
+            VelratoNumberDisplayHooks.ReceiptBalanceFields(),
+            Sub(args) VelratoNumberDisplayHooks.ReceiptLegacyDisplay(GridView2, args), Nothing)
+        VelratoDocumentStateMark.Attach(Me, GridControl1, LblTitel, DeletedDocumentLable, DonDocumentLable)
         If VelratoReceiptFastSave.Enabled(ProgDr) Then VelratoReceiptFastSave.WarmSchemas(OBJ.SQLconn.ConnectionString)
         VelratoReceiptFastSave.PartyLeafResolver =
             Function(cn, tr, partyID, controlTreeID)

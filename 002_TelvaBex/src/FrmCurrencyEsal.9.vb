@@ -50,7 +50,7 @@ Partial Public Class FrmCurrencyEsal
             & " FROM TblEsal a WHERE EsalID=" & Me.EsalID.Text & " AND DocumentType=" & DocumentType_Sheet & Cond
         ERR = OBJ.GetDataRowByQuery(Sql2, Me)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmCurrencyEsal.LoadEsalHeader", Me, MessageBoxIcon.Error)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmCurrencyEsal.LoadEsalHeader", Me, MessageBoxIcon.Error)
         End If
         SkipSetCurrSarf = False
         UpdateForeignRateField()
@@ -63,7 +63,7 @@ Partial Public Class FrmCurrencyEsal
                     Dim MomentCost As Decimal? = SilaReceiptEntryService.WaitingDesktopCurrencySaleMomentCost(OBJ.SQLconn.ConnectionString, OBJ.ToDec(Me.EsalID.Text), OBJ.ToDec(DocumentType_Sheet))
                     If MomentCost.HasValue Then CurrCost_da.Text = OBJ.ToDec(MomentCost.Value, "n3")
                 Catch ex As Exception
-                    FrmSilaErrorDetails.ShowFailure("تعذر قراءة تكلفة العملة الحالية. أعد تحميل الإذن قبل اعتماده.", ex, "FrmCurrencyEsal.LoadEsalHeader", Me, "", "")
+                    FrmVelratoErrorDetails.ShowFailure("تعذر قراءة تكلفة العملة الحالية. أعد تحميل الإذن قبل اعتماده.", ex, "FrmCurrencyEsal.LoadEsalHeader", Me, "", "")
                 End Try
             End If
         End If

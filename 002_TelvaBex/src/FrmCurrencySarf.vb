@@ -211,7 +211,7 @@ Public Class FrmCurrencySarf
       Dim insertResult = OBJ.AddNewRowByTableNameWithIdentityCached("TblCurrency", "CurrID", OBJ.ToDec(User, Nothing), Me, 0L, 0L)
       ERR = insertResult.ErrorMessage
       If ERR <> "" Then
-        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbCrLf & ERR, "FrmCurrencySarf.BtnSave_Click", Me, MessageBoxIcon.Error)
+        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbCrLf & ERR, "FrmCurrencySarf.BtnSave_Click", Me, MessageBoxIcon.Error)
         Exit Sub
       End If
       ' CurrID takes the identity returned by the insert. If no serial was derived, CurrNo falls
@@ -250,7 +250,7 @@ Public Class FrmCurrencySarf
       Dim saveOperation As SilaSaveStatusOperation = SaveStatus.BeginOperation()
       ERR = OBJ.UpdateRowByTableName("TblCurrency", "CurrID", CurrID.Text, Me, False, False, Nothing)
       If ERR <> "" Then
-        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & vbCrLf & ERR, "FrmCurrencySarf.BtnSave_Click", Me, MessageBoxIcon.Error)
+        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & vbCrLf & ERR, "FrmCurrencySarf.BtnSave_Click", Me, MessageBoxIcon.Error)
         Exit Sub
       End If
       SaveStatus.ReportSaved(saveOperation, "تم الحفظ")
@@ -371,7 +371,7 @@ Public Class FrmCurrencySarf
     End Using
 
     If ERR <> "" Then
-      FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmCurrencySarf.CurrID_KeyDown", Me, MessageBoxIcon.Error)
+      FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmCurrencySarf.CurrID_KeyDown", Me, MessageBoxIcon.Error)
     End If
     If rowExists Then SaveStatus.ReportLoaded()
     ' The view is logged even when the read failed.

@@ -71,7 +71,7 @@ Public Class FrmDocEiada
         ' either way, so it shows what the database now holds.
         ERR = OBJ.AddNewRowByDelete("TblDocEiada", "EiadaNo", OBJ.ToDec(EiadaNo.Text), "", Me, False, True, GridView1)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmDocEiada.BtnSave_Click", Me, MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmDocEiada.BtnSave_Click", Me, MessageBoxIcon.Warning)
         Else
             Call SetUserHistory(0, OBJ.ToDec(EiadaNo.Text), "حفظ أطباء القسم", "حفظ أطباء القسم [ " & Me.EiadaName.Text.Trim & " ]  عند الساعة: " & Now & " ")
         End If
@@ -90,7 +90,7 @@ Public Class FrmDocEiada
         Dim sql As String = "UPDATE TblDocEiada SET Del=1, DeleteUser=" & User & ", DeleteDate='" & Format(Now, "yyyy-MM-dd") & "', DeleteTime='" & Format(Now, "HH:mm:ss") & "' WHERE EiadaNo=" & OBJ.ToDec(EiadaNo.Text)
         ERR = OBJ.SqlCommand(sql, False)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmDocEiada.BtnDelete_Click", Me, MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmDocEiada.BtnDelete_Click", Me, MessageBoxIcon.Warning)
         Else
             Call SetUserHistory(0, OBJ.ToDec(EiadaNo.Text), "حذف أطباء القسم", "حذف أطباء القسم [ " & Me.EiadaName.Text.Trim & " ]  عند الساعة: " & Now & " ")
         End If

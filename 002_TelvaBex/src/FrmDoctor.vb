@@ -280,7 +280,7 @@ Public Class FrmDoctor
 
                     ERR = OBJ.AddNewRowByTableName("TblDoctor", Me)
                     If ERR <> "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmDoctor.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmDoctor.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
                     Else
                         ' The new doctor's number is read back as the highest DocNo in TblDoctor
                         ' right after the insert.
@@ -396,7 +396,7 @@ Public Class FrmDoctor
                             ERR += "تم إلغاء حفظ السجل, رقم حـسـاب غير صالح"
                         End If
                         If ERR.Trim() <> "" Then
-                            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ بعض السجلات" & vbCrLf & ERR.Trim(), "FrmDoctor.BtnSave_Click", Me, MessageBoxIcon.Hand)
+                            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ بعض السجلات" & vbCrLf & ERR.Trim(), "FrmDoctor.BtnSave_Click", Me, MessageBoxIcon.Hand)
                         Else
                             ' The new account's TreeID is read back as the highest TreeID under
                             ' the parent. The doctor row is then linked to it and its Del flag is
@@ -426,7 +426,7 @@ Public Class FrmDoctor
                             })
                     ERR = OBJ.UpdateRowByTableName("TblDoctor", "DocNo", OBJ.ToDec(DocNo.Text), Me)
                     If ERR <> "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmDoctor.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmDoctor.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
                     Else
 
                         Dim cDr As String = "UPDATE TblDoctor SET EditUser=" & User & ", EditDate='" & Format(Now, "yyyy-MM-dd") & "', EditTime='" & Format(Now, "HH:mm:ss") & "' WHERE DocNo=" & OBJ.ToDec(DocNo.Text)
@@ -442,7 +442,7 @@ Public Class FrmDoctor
                     ERR = OBJ.SqlCommand(TreeUpdate)
 
                     If ERR <> "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmDoctor.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmDoctor.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
                     End If
 
                 End If
@@ -477,11 +477,11 @@ Public Class FrmDoctor
         Dim cDr As String = "UPDATE TblDoctor SET Del=1, DeleteUser=" & User & ", DeleteDate='" & Format(Now, "yyyy-MM-dd") & "', DeleteTime='" & Format(Now, "HH:mm:ss") & "' WHERE DocNo=" & OBJ.ToDec(DocNo.Text)
         ERR = OBJ.SqlCommand(cDr)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmDoctor.BtnDelete_Click", Me, MessageBoxIcon.Exclamation)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmDoctor.BtnDelete_Click", Me, MessageBoxIcon.Exclamation)
         End If
         ERR = OBJ.SqlCommand("UPDATE TblTree SET HideTree=1 WHERE TreeID=" & OBJ.ToDec(TreeID.Text))
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmDoctor.BtnDelete_Click", Me, MessageBoxIcon.Exclamation)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmDoctor.BtnDelete_Click", Me, MessageBoxIcon.Exclamation)
         Else
             ' History is written only when hiding the account succeeded.
             SetUserHistory(0, CLng(OBJ.ToDec(DocNo.Text)), "حذف طبيب", "حذف طبيب [ " & OBJ.ToDec(DocNo.Text) & " - " & DocName.Text.Trim & " ]  عند الساعة: " & Now & " ")
@@ -674,7 +674,7 @@ Public Class FrmDoctor
                 Ch_price_exam.Checked = True
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmDoctor.GridView_DoubleClick", Me, ex.Message, MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmDoctor.GridView_DoubleClick", Me, ex.Message, MessageBoxIcon.Warning)
         End Try
     End Sub
     ''' <summary>

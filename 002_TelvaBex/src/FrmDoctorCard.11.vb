@@ -152,7 +152,7 @@ Partial Public Class FrmDoctorCard
                 End If
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmDoctorCard.BtnPrint_MouseDown", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmDoctorCard.BtnPrint_MouseDown", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 

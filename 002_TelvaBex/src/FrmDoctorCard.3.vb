@@ -126,7 +126,7 @@ Partial Public Class FrmDoctorCard
                 PatientOrdersScope = currentScope
                 PatientOrdersInbox.Visible = True
             Catch ex As Exception
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmDoctorCard.LoadPatientOrders", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmDoctorCard.LoadPatientOrders", Me, ex.Message, MessageBoxIcon.Exclamation, "")
             End Try
         End If
     End Sub
@@ -312,7 +312,7 @@ Partial Public Class FrmDoctorCard
             RefreshMedicalWorklists()
             PatientFile.RefreshFile()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmDoctorCard.OpenMedicalService", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmDoctorCard.OpenMedicalService", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 
@@ -343,7 +343,7 @@ Partial Public Class FrmDoctorCard
                 PrintPatientFileSummary()
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmDoctorCard.MedicalMenuItemClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmDoctorCard.MedicalMenuItemClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 

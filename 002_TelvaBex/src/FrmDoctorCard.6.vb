@@ -196,7 +196,7 @@ Partial Public Class FrmDoctorCard
             Try
                 SetUserHistory(0, CurrentVisit.FatoraID, If(completeEncounter, "إنهاء مقابلة", "حفظ مقابلة"), "المريض " & CurrentVisit.SickNo.ToString() & "، الطبيب " & WorkspaceSession.DoctorName & "، السجل " & CurrentEncounterID.ToString())
             Catch historyEx As Exception
-                FrmSilaErrorDetails.ShowFailureWithSeverity(
+                FrmVelratoErrorDetails.ShowFailureWithSeverity(
                     "حُفظت المقابلة. أعد فتحها للتحقق.",
                     historyEx,
                     "FrmDoctorCard.TrySaveDoctorCard",
@@ -207,7 +207,7 @@ Partial Public Class FrmDoctorCard
             End Try
             Return True
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "لم يتم حفظ الزيارة. البيانات المدخلة ما زالت على الشاشة.",
                 ex,
                 "FrmDoctorCard.TrySaveDoctorCard",
@@ -303,7 +303,7 @@ Partial Public Class FrmDoctorCard
                 End Using
             End Using
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.",
                 ex,
                 "FrmDoctorCard.BtnPrintHistoryPhysical_Click",

@@ -47,7 +47,7 @@ Partial Public Class FrmEsal
         Catch ex As Exception
             ' No error dialog is shown over a disposed form.
             If Not IsDisposed Then
-                FrmSilaErrorDetails.ShowFailure("تعذر عرض البيانات. أعد فتح الشاشة ثم حاول مرة أخرى.", ex, "FrmEsal.FillGrid", Me, "", "")
+                FrmVelratoErrorDetails.ShowFailure("تعذر عرض البيانات. أعد فتح الشاشة ثم حاول مرة أخرى.", ex, "FrmEsal.FillGrid", Me, "", "")
             End If
         End Try
 
@@ -62,7 +62,7 @@ Partial Public Class FrmEsal
             End If
             PrintAfterShortcut()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر اعتماد الإيصال وطباعته.", ex, "FrmEsal.ApproveThenPrint", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر اعتماد الإيصال وطباعته.", ex, "FrmEsal.ApproveThenPrint", Me, "", "")
         End Try
     End Sub
 

@@ -146,7 +146,7 @@ Public Class FrmEiada
         If storeIDValue = 0 Then
             ERR = OBJ.SqlCommand("INSERT INTO TblStore (StoreName, StoreTreeID) VALUES (N'" & escapedStoreName & "', 0)", False)
             If ERR.Trim <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ مخزن العيادة" & vbCrLf & ERR.Trim, "FrmEiada.CreateOrSelectClinicStore", Me, MessageBoxIcon.Error)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ مخزن العيادة" & vbCrLf & ERR.Trim, "FrmEiada.CreateOrSelectClinicStore", Me, MessageBoxIcon.Error)
                 Return False
             End If
             ' The new StoreID is read back by name, taking the highest matching ID.
@@ -160,7 +160,7 @@ Public Class FrmEiada
         If LoadedEiadaNo > 0 AndAlso OBJ.CheckRecordExsist("SELECT TOP(1) EiadaNo FROM TblEiada WHERE EiadaNo=" & LoadedEiadaNo & " AND ISNULL(Del,0)<>1") Then
             ERR = OBJ.SqlCommand("UPDATE TblEiada SET StoreID=" & OBJ.ToDec(StoreID.Text) & " WHERE EiadaNo=" & LoadedEiadaNo, False)
             If ERR.Trim <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "تم حفظ المخزن ولم يتم ربطه بالقسم" & vbCrLf & ERR.Trim, "FrmEiada.CreateOrSelectClinicStore", Me, MessageBoxIcon.Warning)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "تم حفظ المخزن ولم يتم ربطه بالقسم" & vbCrLf & ERR.Trim, "FrmEiada.CreateOrSelectClinicStore", Me, MessageBoxIcon.Warning)
                 ' The store row already exists at this point. Running this again finds it by name
                 ' and does not insert a second one.
                 Return False
@@ -204,7 +204,7 @@ Public Class FrmEiada
         Try
             result = HospitalBootstrapService.SaveClinic(OBJ.SQLconn.ConnectionString, request, TelvaBex.User)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("لم يتم حفظ القسم.", ex, "FrmEiada.BtnSave_Click", Me, "لم يتم حفظ القسم" & vbCrLf & ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("لم يتم حفظ القسم.", ex, "FrmEiada.BtnSave_Click", Me, "لم يتم حفظ القسم" & vbCrLf & ex.Message, MessageBoxIcon.Error, "")
             Return
         End Try
 
@@ -245,13 +245,13 @@ Public Class FrmEiada
         Dim SQL As String = "UPDATE TblEiada SET Del=1, DeleteUser=" & TelvaBex.User & ", DeleteDate='" & Format(Now, "yyyy-MM-dd") & "', DeleteTime='" & Format(Now, "HH:mm:ss") & "' WHERE EiadaNo=" & OBJ.ToDec(EiadaNo.Text)
         ERR = OBJ.SqlCommand(SQL, False)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmEiada.BtnDelete_Click", Me, MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmEiada.BtnDelete_Click", Me, MessageBoxIcon.Warning)
         End If
         ' Also hides the department's account in TblTree. History is written only if this step
         ' succeeds.
         ERR = OBJ.SqlCommand("UPDATE TblTree SET HideTree=1 WHERE TreeID=" & OBJ.ToDec(TreeID.Text), False)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmEiada.BtnDelete_Click", Me, MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmEiada.BtnDelete_Click", Me, MessageBoxIcon.Warning)
         Else
             SetUserHistory(0, OBJ.ToDec(EiadaNo.Text), "حذف قسم مستشفى", "حذف قسم مستشفى [ " & OBJ.ToDec(EiadaNo.Text) & " - " & EiadaName.Text.Trim & " ]  عند الساعة: " & Now & " ")
         End If
@@ -353,7 +353,7 @@ Public Class FrmEiada
                     Dim SQL As String = "UPDATE TblEiadaType SET Del=1, DeleteUser=" & TelvaBex.User & ", DeleteDate='" & Format(Now, "yyyy-MM-dd") & "', DeleteTime='" & Format(Now, "HH:mm:ss") & "' WHERE EiadaTypeName=N'" & EiadaTypeName.Text.Trim.Replace("'", "''") & "'"
                     ERR = OBJ.SqlCommand(SQL, False)
                     If ERR <> "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmEiada.EiadaTypeName_KeyDown", Me, MessageBoxIcon.Warning)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmEiada.EiadaTypeName_KeyDown", Me, MessageBoxIcon.Warning)
                     End If
                     OBJ.FillDxList(EiadaTypeName, "SELECT * FROM TblEiadaType WHERE ISNULL(Del,0)<>1", "EiadaTypeName", "EiadaTypeNo")
                 End If
@@ -412,7 +412,7 @@ Public Class FrmEiada
             End If
             SetStoreValue(StoreIDValue, StoreNameValue)
         Catch msg As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", msg, "FrmEiada.GridView_DoubleClick", Me, msg.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", msg, "FrmEiada.GridView_DoubleClick", Me, msg.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 

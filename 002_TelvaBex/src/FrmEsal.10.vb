@@ -233,16 +233,16 @@ Partial Public Class FrmEsal
                 ' receipts at the same moment.
                 ERR = OBJ.AddFieldRow(TblEsalNo, New Dictionary(Of String, Object) From {{"SaveUser", User}})
                 If ERR.Trim <> "" Then
-                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmEsal.BtnSave_Click", Me, ERR, "")
+                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmEsal.BtnSave_Click", Me, ERR, "")
                 Else
                     EsalID.Text = OBJ.GetMaxID(TblEsalNo, "EsalID", "WHERE SaveUser=" & User)
                     If DocumentNo.Text.Trim = "" Then DocumentNo.Text = EsalID.Text.Trim
                 End If
                 ' Without a reserved ID the main row would be saved under ID 0, so the save stops
                 ' here.
-                If OBJ.ToDec(EsalID.Text, Nothing) = 0 Then FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmEsal.BtnSave_Click", Me, ERR, "") : Return
+                If OBJ.ToDec(EsalID.Text, Nothing) = 0 Then FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmEsal.BtnSave_Click", Me, ERR, "") : Return
                 ERR = OBJ.AddNewRowByTableName("TblEsal", Me, False, Nothing)
-                If ERR <> "" Then FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmEsal.BtnSave_Click", Me, ERR, "")
+                If ERR <> "" Then FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmEsal.BtnSave_Click", Me, ERR, "")
                 IsEsalSaved = True
                 '---------------------------------------------------------------- User History ----------------------------------------------------------------------
                 DebitAdditions = "الحساب المدين: [ " & TreeName_ma.Text & " ]  - الحساب الدائن: [ " & TreeName_da.Text & " ]  - القيمة: [ " & OBJ.ToDec(CurrEsalAlQema.Text, "0.000") & " ]  - الخصم: [ " & OBJ.ToDec(CurrEsalAlkhasm.Text, "0.000") & " ]  - البيان: [ " & EsalNote.Text.Trim & " ]   "
@@ -267,12 +267,12 @@ Partial Public Class FrmEsal
                 ClassificationEditor.FlushPending()
                 ClassificationEditor.Level = SilaDocumentClassificationChange.ReadStoredLevel(New VelratoDocumentClassificationIdentity("receipt", CLng(OBJ.ToDec(EsalID.Text, Nothing)), CLng(OBJ.ToDec(DocumentType_Sheet, Nothing))))
                 ERR = OBJ.UpdateRowByQuery("SELECT TOP(1) * FROM TblEsal a WHERE EsalID=" & OBJ.ToDec(EsalID.Text, Nothing) & "  AND DocumentType=" & DocumentType_Sheet, Me)
-                If ERR <> "" Then FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmEsal.BtnSave_Click", Me, ERR, "") : Return
+                If ERR <> "" Then FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmEsal.BtnSave_Click", Me, ERR, "") : Return
                 ' Saving an existing receipt always clears its deleted state. It also stamps the
                 ' edit user and time over whatever UpdateRowByQuery wrote.
                 Dim SQLcmd As String = "UPDATE TblEsal SET Del=0, EditUser=" & User & ", EditDate='" & Format(Now, "yyyy-MM-dd") & "', EditTime='" & Format(Now, "HH:mm:ss") & "', DeleteUser=NULL, DeleteDate=NULL, DeleteTime=NULL WHERE EsalID=" & OBJ.ToDec(EsalID.Text, Nothing) & "  AND DocumentType=" & DocumentType_Sheet & ""
                 ERR = OBJ.SqlCommand(SQLcmd, False)
-                If ERR <> "" Then FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmEsal.BtnSave_Click", Me, ERR, "") : Return
+                If ERR <> "" Then FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmEsal.BtnSave_Click", Me, ERR, "") : Return
 
                 '---------------------------------------------------------------- User History ----------------------------------------------------------------------
                 Dim DebitAdditions As String
@@ -333,7 +333,7 @@ Partial Public Class FrmEsal
                 Me.Close()
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر حفظ الإيصال. أعد تحميله للتحقق من حالته.", ex, "Receipt.Edit", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر حفظ الإيصال. أعد تحميله للتحقق من حالته.", ex, "Receipt.Edit", Me, "", "")
         Finally
             ' Runs on success, refusal and exception alike, so the lock never outlives the click.
             If editLock IsNot Nothing Then editLock.Dispose()

@@ -86,7 +86,7 @@ Partial Public Class FrmEsal
                         End If
                         DataLoadedSuccessfully = ERR = ""
                         If ERR <> "" Then
-                            FrmSilaErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.",
+                            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.",
                                                             New InvalidOperationException(ERR), "FrmEsal.EsalID_KeyDown", Me, ERR, "")
                         End If
 

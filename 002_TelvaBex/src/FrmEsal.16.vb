@@ -274,7 +274,7 @@ Go:
         ' Negative handles are not data rows. Negative values are tinted green, positive coral,
         ' and zero keeps the normal color.
         If GridView1.RowCount = 0 Or e.RowHandle < 0 Then Exit Sub
-        Dim Gelena As Decimal = SilaNumberDisplayHooks.ReceiptLegacyValue(GridView1, e.RowHandle, Function(value As Object) CDec(OBJ.ToDec(value)))
+        Dim Gelena As Decimal = VelratoNumberDisplayHooks.ReceiptLegacyValue(GridView1, e.RowHandle, Function(value As Object) CDec(OBJ.ToDec(value)))
         If Gelena < 0 Then
             e.Appearance.BackColor2 = Color.FromArgb(150, Color.LightGreen)
         ElseIf Gelena > 0 Then
@@ -290,7 +290,7 @@ Go:
         ' amount stays in the receipt's currency.
         If GridView1.GetFocusedRowCellDisplayText(colCurrName) = CurrName.Text.Split("-")(0).Trim Then
 
-            Dim Gelena As Decimal = SilaNumberDisplayHooks.ReceiptLegacyValue(GridView1, GridView1.FocusedRowHandle, Function(value As Object) CDec(OBJ.ToDec(value)))
+            Dim Gelena As Decimal = VelratoNumberDisplayHooks.ReceiptLegacyValue(GridView1, GridView1.FocusedRowHandle, Function(value As Object) CDec(OBJ.ToDec(value)))
             CurrEsalAlQema.Text = Math.Abs(Gelena)
             CurrEsalAlQema.Select()
             CurrEsalAlQema.SelectAll()

@@ -192,7 +192,7 @@ Partial Public Class FrmEsal
                 Dim relinkedJournalID = SilaReceiptLifecycle.RelinkEmptyJournalCommitted(OBJ.SQLconn.ConnectionString, OBJ.ToDec(EsalID.Text), DocumentType_Sheet)
                 If relinkedJournalID > 0 Then QaidID.Text = relinkedJournalID
             Catch ex As Exception
-                FrmSilaErrorDetails.ShowFailure("تعذر تجهيز قيد الإيصال لفك القفل.", ex, "FrmEsal.DonDocumentLable_Click", Me, ex.Message, "")
+                FrmVelratoErrorDetails.ShowFailure("تعذر تجهيز قيد الإيصال لفك القفل.", ex, "FrmEsal.DonDocumentLable_Click", Me, ex.Message, "")
                 Exit Sub
             End Try
         End If

@@ -78,7 +78,7 @@ Partial Public Class FrmEsal
             }
             FrmFat.Show(Me)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر عرض البيانات. أعد فتح الشاشة ثم حاول مرة أخرى.", ex, "FrmEsal.GridView2_DoubleClick", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر عرض البيانات. أعد فتح الشاشة ثم حاول مرة أخرى.", ex, "FrmEsal.GridView2_DoubleClick", Me, "", "")
         End Try
     End Sub
 
@@ -304,7 +304,7 @@ Partial Public Class FrmEsal
         Catch ex As InvalidOperationException
             XtraMessageBox.Show(ex.Message, "تصدير إلى سيلا", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر تصدير المستند إلى إكسل.", ex, "FrmEsal.BtnExportSila_Click", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر تصدير المستند إلى إكسل.", ex, "FrmEsal.BtnExportSila_Click", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 

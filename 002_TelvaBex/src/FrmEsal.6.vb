@@ -62,7 +62,7 @@ Partial Public Class FrmEsal
             If OBJ.CheckRecordExsist("SELECT QaidID FROM TblQaidNo WHERE QaidID=" & OBJ.ToDec(QaidID.Text, Nothing)) = True Then
                 ERR = OBJ.UpdateRowByQuery("SELECT * FROM TblQaidNo WHERE QaidID=" & OBJ.ToDec(QaidID.Text, Nothing), Me)
                 If ERR.Trim() <> "" Then
-                    FrmSilaErrorDetails.ShowFailure(
+                    FrmVelratoErrorDetails.ShowFailure(
                         "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
                         New InvalidOperationException(ERR),
                         "FrmEsal.SaveTblQaid",
@@ -92,7 +92,7 @@ Partial Public Class FrmEsal
             ' A zero id means no header was found, so stop before writing lines that would have no
             ' header.
             If ERR <> "" OrElse OBJ.ToDec(QaidID.Text, Nothing) = 0 Then
-                FrmSilaErrorDetails.ShowFailure(
+                FrmVelratoErrorDetails.ShowFailure(
                     "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
                     New InvalidOperationException(ERR),
                     "FrmEsal.SaveTblQaid",
@@ -105,7 +105,7 @@ Partial Public Class FrmEsal
             ' Store the entry id on the receipt so a later save reuses this header.
             ERR = OBJ.SqlCommand("UPDATE TblEsal SET QaidID=" & QaidID.Text & " WHERE EsalID=" & OBJ.ToDec(EsalID.Text, Nothing) & "  AND DocumentType=" & DocumentType_Sheet & "", False)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowFailure(
+                FrmVelratoErrorDetails.ShowFailure(
                     "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
                     New InvalidOperationException(ERR),
                     "FrmEsal.SaveTblQaid",
@@ -138,7 +138,7 @@ Partial Public Class FrmEsal
         If OBJ.ToDec(GarmetraAmalID.Text, Nothing) <> 0 Then
             ERR = OBJ.SqlCommand("UPDATE TblGarmetraAmal SET GarmetraAmalState=1 WHERE GarmetraAmalID=" & OBJ.ToDec(GarmetraAmalID.Text, Nothing) & " AND DocumentType=7777", False)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowFailure(
+                FrmVelratoErrorDetails.ShowFailure(
                     "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
                     New InvalidOperationException(ERR),
                     "FrmEsal.SaveTblQaid",
@@ -204,7 +204,7 @@ Partial Public Class FrmEsal
 
                 ERR = OBJ.AddFieldRow("TblQaid", SaveConvertInfo1)
                 If ERR <> "" Then
-                    FrmSilaErrorDetails.ShowFailure(
+                    FrmVelratoErrorDetails.ShowFailure(
                         "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
                         New InvalidOperationException(ERR),
                         "FrmEsal.SaveTblQaid",
@@ -263,7 +263,7 @@ Partial Public Class FrmEsal
 
                 ERR = OBJ.AddFieldRow("TblQaid", SaveConvertInfo3)
                 If ERR <> "" Then
-                    FrmSilaErrorDetails.ShowFailure(
+                    FrmVelratoErrorDetails.ShowFailure(
                         "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
                         New InvalidOperationException(ERR),
                         "FrmEsal.SaveTblQaid",
@@ -326,7 +326,7 @@ Partial Public Class FrmEsal
 
                 ERR = OBJ.AddFieldRow("TblQaid", SaveConvertInfo1)
                 If ERR <> "" Then
-                    FrmSilaErrorDetails.ShowFailure(
+                    FrmVelratoErrorDetails.ShowFailure(
                         "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
                         New InvalidOperationException(ERR),
                         "FrmEsal.SaveTblQaid",
@@ -381,7 +381,7 @@ Partial Public Class FrmEsal
 
                 ERR = OBJ.AddFieldRow("TblQaid", SaveConvertInfo3)
                 If ERR <> "" Then
-                    FrmSilaErrorDetails.ShowFailure(
+                    FrmVelratoErrorDetails.ShowFailure(
                         "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
                         New InvalidOperationException(ERR),
                         "FrmEsal.SaveTblQaid",
@@ -397,7 +397,7 @@ Partial Public Class FrmEsal
         ' Reports errors from the header line and the amount credit line, which were not checked
         ' where they were written.
         If ERR.Trim <> "" Then
-            FrmSilaErrorDetails.ShowFailure(
+            FrmVelratoErrorDetails.ShowFailure(
                 "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
                 New InvalidOperationException(ERR),
                 "FrmEsal.SaveTblQaid",
@@ -410,7 +410,7 @@ Partial Public Class FrmEsal
         ' discount lines too.
         ERR = SilaDimensionTags.SyncQaidNoProject(QaidID.Text, ProjectID.Text, ProjectItemID.Text)
         If ERR.Trim <> "" Then
-            FrmSilaErrorDetails.ShowFailure(
+            FrmVelratoErrorDetails.ShowFailure(
                 "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
                 New InvalidOperationException(ERR),
                 "FrmEsal.SaveTblQaid",
@@ -421,7 +421,7 @@ Partial Public Class FrmEsal
         End If
         ERR = SilaDimensionTags.SyncQaidBranch(QaidID.Text, 0, 0, BranchID.Text)
         If ERR.Trim <> "" Then
-            FrmSilaErrorDetails.ShowFailure(
+            FrmVelratoErrorDetails.ShowFailure(
                 "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
                 New InvalidOperationException(ERR),
                 "FrmEsal.SaveTblQaid",
@@ -435,7 +435,7 @@ Partial Public Class FrmEsal
         ' recalculation, so the recalculated balances include it.
         ERR = SaveReceiptCurrencyDifferenceSettlementByCost()
         If ERR.Trim <> "" Then
-            FrmSilaErrorDetails.ShowFailure(
+            FrmVelratoErrorDetails.ShowFailure(
                 "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
                 New InvalidOperationException(ERR),
                 "FrmEsal.SaveTblQaid",

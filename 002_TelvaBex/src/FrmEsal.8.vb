@@ -31,12 +31,12 @@ Partial Public Class FrmEsal
         ' Disposing the previous hook first means a second Load leaves only one display hook on
         ' GridView1, not two.
         If _receiptNumberDisplay IsNot Nothing Then _receiptNumberDisplay.Dispose()
-        _receiptNumberDisplay = SilaNumberDisplayHooks.AttachGrid(Me, GridView1, OBJ.SQLconn.ConnectionString, Function() OBJ.SQLconn.ConnectionString, SilaNumberDisplayHooks.ReceiptBalanceFields(),
-            Sub(args As DevExpress.XtraGrid.Views.Base.CustomColumnDisplayTextEventArgs) SilaNumberDisplayHooks.ReceiptLegacyDisplay(GridView1, args), Nothing)
+        _receiptNumberDisplay = VelratoNumberDisplayHooks.AttachGrid(Me, GridView1, OBJ.SQLconn.ConnectionString, Function() OBJ.SQLconn.ConnectionString, VelratoNumberDisplayHooks.ReceiptBalanceFields(),
+            Sub(args As DevExpress.XtraGrid.Views.Base.CustomColumnDisplayTextEventArgs) VelratoNumberDisplayHooks.ReceiptLegacyDisplay(GridView1, args), Nothing)
 
         SilaPendingDocumentWatermark.Attach(GridControl1, Function() BtnWaithigEsalMesg.Visible,
             BtnWaithigEsalMesg)
-        SilaDocumentStateMark.Attach(Me, GridControl1, LblTitel,
+        VelratoDocumentStateMark.Attach(Me, GridControl1, LblTitel,
             DeletedDocumentLable, DonDocumentLable, BtnWaithigEsalMesg)
         ' The schemas are warmed only when fast save is enabled. The party resolver is assigned on
         ' every Load either way.

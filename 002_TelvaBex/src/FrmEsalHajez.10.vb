@@ -200,7 +200,7 @@ Partial Public Class FrmEsalHajez
         Catch ex As Exception
             ' Restored so a later save can retry the same party.
             _pendingPartyDa = sideDa
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmEsalHajez.ResolvePendingParties",
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmEsalHajez.ResolvePendingParties",
                                                         Me, ex.Message, MessageBoxIcon.Exclamation, "")
             Return False
         End Try

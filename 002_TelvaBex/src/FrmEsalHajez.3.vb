@@ -50,7 +50,7 @@ Partial Public Class FrmEsalHajez
             If OBJ.CheckRecordExsist("SELECT QaidID FROM TblQaidNo WHERE QaidID=" & OBJ.ToDec(QaidID.Text)) Then
                 ERR = OBJ.UpdateRowByQuery("SELECT * FROM TblQaidNo WHERE QaidID=" & OBJ.ToDec(QaidID.Text), Me)
                 If ERR.Trim() <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & Microsoft.VisualBasic.vbCrLf & ERR.Trim(), "FrmEsalHajez.SaveTblQaid", Me, MessageBoxIcon.Error)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & Microsoft.VisualBasic.vbCrLf & ERR.Trim(), "FrmEsalHajez.SaveTblQaid", Me, MessageBoxIcon.Error)
                 End If
             Else
                 OBJ.SqlCommand("DELETE FROM TblQaid WHERE QaidID=" & OBJ.ToDec(QaidID.Text) & "")
@@ -75,12 +75,12 @@ Partial Public Class FrmEsalHajez
             QaidID.Text = OBJ.GetMaxID("TblQaidNo", "QaidID", "WHERE SaveUser=" & User)
             ' A QaidID of 0 counts as a failure even when no error text was returned.
             If ERR <> "" OrElse OBJ.ToDec(QaidID.Text) = 0 Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & Microsoft.VisualBasic.vbCrLf & ERR.Trim(), "FrmEsalHajez.SaveTblQaid", Me, MessageBoxIcon.Error)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & Microsoft.VisualBasic.vbCrLf & ERR.Trim(), "FrmEsalHajez.SaveTblQaid", Me, MessageBoxIcon.Error)
                 Exit Sub
             Else
                 ERR = OBJ.SqlCommand("UPDATE TblEsal SET QaidID=" & QaidID.Text & " WHERE EsalID=" & OBJ.ToDec(EsalID.Text) & "  AND DocumentType=" & DocumentType_Sheet & "")
                 If ERR <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & Microsoft.VisualBasic.vbCrLf & ERR.Trim(), "FrmEsalHajez.SaveTblQaid", Me, MessageBoxIcon.Error)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & Microsoft.VisualBasic.vbCrLf & ERR.Trim(), "FrmEsalHajez.SaveTblQaid", Me, MessageBoxIcon.Error)
                     Exit Sub
                 End If
             End If
@@ -140,7 +140,7 @@ Partial Public Class FrmEsalHajez
                 SilaDataAccess.WithNumericDimensionFields(dta1, QaidFrag))
 
                 If ERR <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & Microsoft.VisualBasic.vbCrLf & ERR.Trim(), "FrmEsalHajez.SaveTblQaid", Me, MessageBoxIcon.Error)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & Microsoft.VisualBasic.vbCrLf & ERR.Trim(), "FrmEsalHajez.SaveTblQaid", Me, MessageBoxIcon.Error)
                     Exit Sub
                 End If
             End If
@@ -262,26 +262,26 @@ Partial Public Class FrmEsalHajez
                 SilaDataAccess.WithNumericDimensionFields(dta2, QaidFrag))
 
                 If ERR <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & Microsoft.VisualBasic.vbCrLf & ERR.Trim(), "FrmEsalHajez.SaveTblQaid", Me, MessageBoxIcon.Error)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & Microsoft.VisualBasic.vbCrLf & ERR.Trim(), "FrmEsalHajez.SaveTblQaid", Me, MessageBoxIcon.Error)
                     Exit Sub
                 End If
             End If
         End If
 
         If ERR.Trim() <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & Microsoft.VisualBasic.vbCrLf & ERR.Trim(), "FrmEsalHajez.SaveTblQaid", Me, MessageBoxIcon.Error)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & Microsoft.VisualBasic.vbCrLf & ERR.Trim(), "FrmEsalHajez.SaveTblQaid", Me, MessageBoxIcon.Error)
             Exit Sub
         End If
         ' Project and branch are synced on the header only after all lines are written without
         ' error.
         ERR = SilaDimensionTags.SyncQaidNoProject(QaidID.Text, ProjectID.Text, ProjectItemID.Text)
         If ERR.Trim() <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & Microsoft.VisualBasic.vbCrLf & ERR.Trim(), "FrmEsalHajez.SaveTblQaid", Me, MessageBoxIcon.Error)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & Microsoft.VisualBasic.vbCrLf & ERR.Trim(), "FrmEsalHajez.SaveTblQaid", Me, MessageBoxIcon.Error)
             Exit Sub
         End If
         ERR = SilaDimensionTags.SyncQaidBranch(QaidID.Text, 0, 0, BranchID.Text)
         If ERR.Trim() <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & Microsoft.VisualBasic.vbCrLf & ERR.Trim(), "FrmEsalHajez.SaveTblQaid", Me, MessageBoxIcon.Error)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & Microsoft.VisualBasic.vbCrLf & ERR.Trim(), "FrmEsalHajez.SaveTblQaid", Me, MessageBoxIcon.Error)
             Exit Sub
         End If
 

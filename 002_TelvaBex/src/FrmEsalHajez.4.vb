@@ -20,7 +20,7 @@ Partial Public Class FrmEsalHajez
     Private Sub FrmEsalHajez_Load(sender As Object, e As EventArgs)
 
         ' Document-state and classification framework.
-        SilaDocumentStateMark.Attach(Me, GroupQema, LblTitel, DeletedDocumentLable, DonDocumentLable, BtnWaithigEsalMesg, ReturnEsalDocumentLable)
+        VelratoDocumentStateMark.Attach(Me, GroupQema, LblTitel, DeletedDocumentLable, DonDocumentLable, BtnWaithigEsalMesg, ReturnEsalDocumentLable)
         ' Edit state is on only for a posted entry (QaidID above zero) whose done label is
         ' showing, and only for a nonzero user.
         VelratoDocumentEditState.Attach(Me, Function() OBJ.ToDec(QaidID.Text) > 0 AndAlso DonDocumentLable.Visible AndAlso OBJ.ToDec(User) <> 0, QaidID, DonDocumentLable)

@@ -193,7 +193,7 @@ Partial Public Class FrmEsalHajez
             ERR = OBJ.AddFieldRow(TblEsalNo, New Dictionary(Of String, Object)() From {
             {"SaveUser", User}})
             If ERR.Trim <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbCrLf & ERR.Trim, "FrmEsalHajez.BtnSave_Click", Me, MessageBoxIcon.Hand)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbCrLf & ERR.Trim, "FrmEsalHajez.BtnSave_Click", Me, MessageBoxIcon.Hand)
             Else
                 EsalID.Text = OBJ.GetMaxID(TblEsalNo, "EsalID", "WHERE SaveUser=" & User)
                 If DocumentNo.Text.Trim = "" Then
@@ -203,12 +203,12 @@ Partial Public Class FrmEsalHajez
             ' Zero means the insert or the ID lookup gave no number, so stop before any TblEsal
             ' row is written.
             If OBJ.ToDec(EsalID.Text) = 0 Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في حفظ السجل" & vbCrLf & ERR.Trim, "FrmEsalHajez.BtnSave_Click", Me, MessageBoxIcon.Hand)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في حفظ السجل" & vbCrLf & ERR.Trim, "FrmEsalHajez.BtnSave_Click", Me, MessageBoxIcon.Hand)
                 Exit Sub
             End If
             ERR = OBJ.AddNewRowByTableName("TblEsal", Me, False, Nothing)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbCrLf & ERR.Trim, "FrmEsalHajez.BtnSave_Click", Me, MessageBoxIcon.Hand)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbCrLf & ERR.Trim, "FrmEsalHajez.BtnSave_Click", Me, MessageBoxIcon.Hand)
                 Exit Sub
             End If
             IsEsalSaved = True
@@ -244,14 +244,14 @@ Partial Public Class FrmEsalHajez
             ERR = OBJ.UpdateRowByQuery("SELECT TOP(1) * FROM TblEsal a WHERE EsalID=" & OBJ.ToDec(EsalID.Text) & "  AND DocumentType=" & DocumentType_Sheet, Me)
 
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & vbCrLf & ERR.Trim, "FrmEsalHajez.BtnSave_Click", Me, MessageBoxIcon.Hand)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & vbCrLf & ERR.Trim, "FrmEsalHajez.BtnSave_Click", Me, MessageBoxIcon.Hand)
                 Exit Sub
             End If
 
             Dim CMD As String = "UPDATE TblEsal SET Del=0, EditUser=" & User & ", EditDate='" & Format(Now, "yyyy-MM-dd") & "', EditTime='" & Format(Now, "HH:mm:ss") & "', DeleteUser=NULL, DeleteDate=NULL, DeleteTime=NULL WHERE EsalID=" & OBJ.ToDec(EsalID.Text) & "  AND DocumentType=" & DocumentType_Sheet & ""
             ERR = OBJ.SqlCommand(CMD, False)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbCrLf & ERR.Trim, "FrmEsalHajez.BtnSave_Click", Me, MessageBoxIcon.Hand)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbCrLf & ERR.Trim, "FrmEsalHajez.BtnSave_Click", Me, MessageBoxIcon.Hand)
                 Exit Sub
             End If
             ' Any edit marks the receipt as unprinted again.

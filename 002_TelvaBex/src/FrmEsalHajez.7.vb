@@ -34,7 +34,7 @@ SilaBranchMode.RefuseAnsweredDocument(Me, SilaBranchHeader.Receipt, OBJ.ToDec(Es
         ' The commands run one at a time, so earlier ones may already be applied when a later one
         ' fails; hence the user is told to re-read the record.
         If ERR.Trim <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حذف السجل" & vbNewLine & ERR.Trim, "FrmEsalHajez.BtnDelete_Click", Me, MessageBoxIcon.Error)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حذف السجل" & vbNewLine & ERR.Trim, "FrmEsalHajez.BtnDelete_Click", Me, MessageBoxIcon.Error)
             Exit Sub
         End If
         ' This runs only after the three updates succeed, and its result is not checked.

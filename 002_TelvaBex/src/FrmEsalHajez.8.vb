@@ -144,11 +144,11 @@ PrintNow:
             If ProgDr("PrintFatoraDirect") = 1 OrElse IsNothing(e) Then
                 Dim CanPrint As Boolean = (IsNothing(e) OrElse e.Button = Windows.Forms.MouseButtons.Left)
                 If CanPrint Then
-                    SilaDocumentStateMark.ApplyToReport(RPT, Me)
+                    VelratoDocumentStateMark.ApplyToReport(RPT, Me)
                     RPT.CreateDocument()
                     RPT.PrintingSystem.ShowPrintStatusDialog = False
                     RPT.PrintingSystem.ShowMarginsWarning = False
-                    SilaDocumentStateMark.ApplyToReport(RPT, Me)
+                    VelratoDocumentStateMark.ApplyToReport(RPT, Me)
                     RPT.Print(PrinterName)
                 ElseIf e.Button = Windows.Forms.MouseButtons.Right Then
                     RPT.DisplayName = LblTitel.Text & " رقـم " & EsalID.Text
@@ -160,7 +160,7 @@ PrintNow:
                         FrmReport.HesabNum = TreeID_ma.Text
                     End If
                     FrmReport.reciver_number = MobileNo.Text
-                    SilaDocumentStateMark.ApplyToReport(RPT, Me)
+                    VelratoDocumentStateMark.ApplyToReport(RPT, Me)
                     RPT.CreateDocument()
                     FrmReport.docViewer.DocumentSource = RPT
                     FrmReport.docViewer.Refresh()
@@ -176,7 +176,7 @@ PrintNow:
                     FrmReport.HesabNum = TreeID_ma.Text
                 End If
                 FrmReport.reciver_number = MobileNo.Text
-                SilaDocumentStateMark.ApplyToReport(RPT, Me)
+                VelratoDocumentStateMark.ApplyToReport(RPT, Me)
                 RPT.CreateDocument()
                 FrmReport.docViewer.DocumentSource = RPT
                 FrmReport.docViewer.Refresh()
@@ -271,7 +271,7 @@ PrintNow:
         SkipSetCurrSarf = True
         Dim sqlSTR As String = "Select *, " & VelratoPartyLinkService.AccountDisplaySql("a.TreeID_ma", "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_ma)") & " As TreeName_ma, " & VelratoPartyLinkService.AccountDisplaySql("a.TreeID_da", "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_da)") & " As TreeName_da, (Select TreeCostName FROM TblTreeCost WHERE TreeCostID=a.TreeCostID_ma) As TreeCostName_ma, (Select TreeCostName FROM TblTreeCost WHERE TreeCostID=a.TreeCostID_da) As TreeCostName_da, (Select WelvezoNaqlListName FROM TblWelvezoNaqlList WHERE WelvezoNaqlListID=a.WelvezoNaqlListID) As WelvezoNaqlListName, (Select WelvezoNaqlCityName FROM TblWelvezoNaqlCity WHERE WelvezoNaqlCityID=a.WelvezoNaqlCityID) As WelvezoNaqlCityName, (SELECT ProjectName FROM TblProject WHERE ProjectID=a.ProjectID) AS ProjectName, (SELECT BranchName FROM TblBranch WHERE BranchID=a.BranchID) AS BranchName FROM TblEsal a WHERE EsalID=" & EsalID.Text & "  AND DocumentType=" & DocumentType_Sheet & "" & CondIDArea
         ERR = OBJ.GetDataRowByQuery(sqlSTR, Me)
-        If ERR <> "" Then FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmEsalHajez.LoadEsalHeader", Me, MessageBoxIcon.Error)
+        If ERR <> "" Then FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmEsalHajez.LoadEsalHeader", Me, MessageBoxIcon.Error)
         SkipSetCurrSarf = False
         ' Focus moves to the account field the user fills for this form type.
         If FormType_Number = 21 Then

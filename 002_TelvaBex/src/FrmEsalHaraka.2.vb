@@ -178,7 +178,7 @@ Partial Public Class FrmEsalHaraka
         ' string again each time it is called.
         Dim snap As VelratoNumberFormat.Snapshot = VelratoNumberFormat.Capture(connString)
 
-        _receiptNumberGrid = SilaNumberDisplayHooks.AttachGridCaptured(
+        _receiptNumberGrid = VelratoNumberDisplayHooks.AttachGridCaptured(
             Me,
             GridView1,
             connString,

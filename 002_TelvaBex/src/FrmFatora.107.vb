@@ -203,7 +203,7 @@ Partial Public Class FrmFatora
             Dim wagesReportLines As DataTable = RptMarbleWagesSheet.CreateSafeTable(pNames)
             ' The amount in words totals Amount over the lines being printed, so a
             ' single-technician sheet shows only that technician's sum.
-            wages.AmountInWords = SilaNumberDisplayHooks.AmountWords(
+            wages.AmountInWords = VelratoNumberDisplayHooks.AmountWords(
                 wagesNumberSnapshot,
                 SilaMarbleReportProjection.Total(wagesReportLines, "Amount"),
                 wages.CurrencyName,
@@ -214,7 +214,7 @@ Partial Public Class FrmFatora
                     FrmReportsDesigner.ApplyLayoutFromXmlBytes(Rpt, reportLayoutBytes)
                     Rpt.Name = RptMarbleWagesSheet.LayoutKey(mode)
                     Rpt.Bind(pNames, wages, mode, canShowWages)
-                    SilaNumberDisplayHooks.BindOutput(Rpt, New SilaNumberDisplayHooks.OutputContext(wagesNumberSnapshot, Nothing, Nothing))
+                    VelratoNumberDisplayHooks.BindOutput(Rpt, New VelratoNumberDisplayHooks.OutputContext(wagesNumberSnapshot, Nothing, Nothing))
                     If Not ApplySavedInvoiceOutputPolicy(Rpt, readContext) Then Return
                     ' Only layouts that define CharTotal receive the words.
                     If Rpt.Parameters("CharTotal") IsNot Nothing Then
@@ -222,7 +222,7 @@ Partial Public Class FrmFatora
                     End If
 
                     VelratoReportBranding.ApplyFooter(Rpt)
-                    SilaNumberDisplayHooks.PrepareBound(Rpt)
+                    VelratoNumberDisplayHooks.PrepareBound(Rpt)
                     Rpt.CreateDocument()
                     frm3.DocumentTitel = RptMarbleWagesSheet.ModeCaption(mode) & " رقم "
                     frm3.DocumentNo = wages.InvoiceNumber
@@ -237,7 +237,7 @@ Partial Public Class FrmFatora
         Catch ex As Exception
             ' No error dialog is raised when the form can no longer host one.
             If Not IsFatoraFormUnavailableForPrint() Then
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmFatora.PrintMarbleWagesAsync", Me, ex.Message, MessageBoxIcon.Warning, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmFatora.PrintMarbleWagesAsync", Me, ex.Message, MessageBoxIcon.Warning, "")
             End If
         Finally
             If pNames IsNot Nothing Then pNames.Dispose()

@@ -62,7 +62,7 @@ Partial Public Class FrmFatora
         ' ignored and printing stops.
         If Not IsFatoraJournalContextCurrent(capturedContext) Then Return False
         If Not String.IsNullOrWhiteSpace(pendingPostingError) Then
-            FrmSilaErrorDetails.ShowFailure("تعذر إكمال ترحيل الفاتورة: " & pendingPostingError.Trim() & vbCrLf & "أعد فتح الفاتورة للتحقق من حالتها قبل المحاولة مرة أخرى.", New InvalidOperationException(pendingPostingError), "Invoice.PendingPosting", Me, pendingPostingError, "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال ترحيل الفاتورة: " & pendingPostingError.Trim() & vbCrLf & "أعد فتح الفاتورة للتحقق من حالتها قبل المحاولة مرة أخرى.", New InvalidOperationException(pendingPostingError), "Invoice.PendingPosting", Me, pendingPostingError, "")
             Return False
         End If
 

@@ -76,7 +76,7 @@ Partial Public Class FrmFatora
             If didDon AndAlso Don Then OrderWorkflowAfterApprove()
             Return didDon
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر إكمال الترحيل. أعد قراءة المستند للتحقق من حالته.", ex, "FrmFatora.FatoraDonAsync", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال الترحيل. أعد قراءة المستند للتحقق من حالته.", ex, "FrmFatora.FatoraDonAsync", Me, "", "")
             Return False
         Finally
             _invoicePostingPreparing = False

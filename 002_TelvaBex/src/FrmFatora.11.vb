@@ -346,7 +346,7 @@ Partial Public Class FrmFatora
             ' unless the save ended as a draft waiting for review.
             If committed Then
                 If Not needsReview Then is_Dirty = False
-                FrmSilaErrorDetails.ShowFailureWithSeverity(If(needsReview,
+                FrmVelratoErrorDetails.ShowFailureWithSeverity(If(needsReview,
                                                                "المسودة لم تُعتمد. سُجل طلب المراجعة؛ أعد القراءة لتحديث العرض.",
                                                                "تم حفظ المستند. أعد تحميله لتحديث العرض."),
                                                             ex, "FrmFatora.CommitInvoiceDocumentAtomic", Me,
@@ -361,7 +361,7 @@ Partial Public Class FrmFatora
             ' the status reports the save as unknown.
             If TypeOf ex Is SilaManufacturingReviewCommitUnknownException Then
                 SaveStatus.ReportSaveUnknown(saveStatusOperation)
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                                                             ex, "FrmFatora.CommitInvoiceDocumentAtomic", Me, ex.Message,
                                                             MessageBoxIcon.Warning, "")
                 Return False
@@ -374,7 +374,7 @@ Partial Public Class FrmFatora
             Dim failure As Exception = ex.GetBaseException()
             ' Only messages from these exception types reach the user. Any other failure shows the
             ' generic text.
-            FrmSilaErrorDetails.ShowFailureWithSeverity(VelratoFailureDiagnostics.CustomerMessage(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(VelratoFailureDiagnostics.CustomerMessage(
                 If(TypeOf failure Is InvalidOperationException OrElse
                    TypeOf failure Is ArgumentException OrElse
                    TypeOf failure Is UnauthorizedAccessException OrElse

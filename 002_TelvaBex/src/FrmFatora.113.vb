@@ -276,7 +276,7 @@ Partial Public Class FrmFatora
                     RegisterSavedInvoiceNumberOutput(FatoraRep, CurrentReadContext, printSnapshot.CurrFatoraAlsafy, InvoiceQuantityNumberFallback(FatoraDT))
                     ' The amount in words uses the net amount and the currency chosen above. The
                     ' third argument is the fractional-part word.
-                    FatoraRep.Parameters("CharTotal").Value = SilaNumberDisplayHooks.AmountWords(CurrentReadContext.NumberFormats, printSnapshot.CurrFatoraAlsafy, CurrCurrency, "جزء", Function(amount, currency, part) OBJ.NumericStrings(amount, currency, part))
+                    FatoraRep.Parameters("CharTotal").Value = VelratoNumberDisplayHooks.AmountWords(CurrentReadContext.NumberFormats, printSnapshot.CurrFatoraAlsafy, CurrCurrency, "جزء", Function(amount, currency, part) OBJ.NumericStrings(amount, currency, part))
                     FatoraRep.Parameters("TreeInfo").Value = BuildFatoraPrintTreeInfo(printSnapshot, CurrCurrency, treetype)
                     ' A zero balance takes the first branch and prints as an amount owed, in red.
                     If OBJ.ToDec(CurrTreeMelsavel) >= 0 Then
@@ -466,7 +466,7 @@ Partial Public Class FrmFatora
 
                     ' If the output policy refuses, the run stops before any document is built.
                     If Not ApplySavedInvoiceOutputPolicy(FatoraRep, CurrentReadContext) Then Return
-                    SilaDocumentStateMark.ApplyToReport(FatoraRep, Me)
+                    VelratoDocumentStateMark.ApplyToReport(FatoraRep, Me)
                     FatoraRep.CreateDocument()
 
                     ' Fit-to-width is set after the document is built.
@@ -487,7 +487,7 @@ Partial Public Class FrmFatora
                             FatoraRep.PrintingSystem.ShowMarginsWarning = False
                             ' The policy and state mark are applied again right before printing.
                             If Not ApplySavedInvoiceOutputPolicy(FatoraRep, CurrentReadContext) Then Return
-                            SilaDocumentStateMark.ApplyToReport(FatoraRep, Me)
+                            VelratoDocumentStateMark.ApplyToReport(FatoraRep, Me)
                             PrintReportGuarded(FatoraRep, DefPrinterName, printSnapshot, CurrentReadContext, "Invoice.DirectPrint")
 
 
@@ -501,7 +501,7 @@ Partial Public Class FrmFatora
                             FrmReport.HesabNum = printSnapshot.TreeID
                             FrmReport.reciver_number = printSnapshot.MobileNo
                             If Not ApplySavedInvoiceOutputPolicy(FatoraRep, CurrentReadContext) Then Return
-                            SilaDocumentStateMark.ApplyToReport(FatoraRep, Me)
+                            VelratoDocumentStateMark.ApplyToReport(FatoraRep, Me)
                             ' The document is rebuilt after the policy was applied again, so the
                             ' preview reflects it.
                             FatoraRep.CreateDocument()
@@ -524,7 +524,7 @@ Partial Public Class FrmFatora
                         FrmReport.HesabNum = printSnapshot.TreeID
                         FrmReport.reciver_number = printSnapshot.MobileNo
                         If Not ApplySavedInvoiceOutputPolicy(FatoraRep, CurrentReadContext) Then Return
-                        SilaDocumentStateMark.ApplyToReport(FatoraRep, Me)
+                        VelratoDocumentStateMark.ApplyToReport(FatoraRep, Me)
                         FatoraRep.CreateDocument()
                         FrmReport.docViewer.DocumentSource = FatoraRep
                         FrmReport.docViewer.Refresh()
@@ -638,7 +638,7 @@ Partial Public Class FrmFatora
                     FatoraRep.Parameters("FatoraNote").Value = printSnapshot.FatoraNote
                     FatoraRep.Parameters("FatoraPCs").Value = printSnapshot.FatoraPCs
                     RegisterSavedInvoiceNumberOutput(FatoraRep, CurrentReadContext, printSnapshot.CurrFatoraAlsafy, InvoiceQuantityNumberFallback(FatoraDT))
-                    FatoraRep.Parameters("CharTotal").Value = SilaNumberDisplayHooks.AmountWords(CurrentReadContext.NumberFormats, printSnapshot.CurrFatoraAlsafy, CurrCurrency, "جزء", Function(amount, currency, part) OBJ.NumericStrings(amount, currency, part))
+                    FatoraRep.Parameters("CharTotal").Value = VelratoNumberDisplayHooks.AmountWords(CurrentReadContext.NumberFormats, printSnapshot.CurrFatoraAlsafy, CurrCurrency, "جزء", Function(amount, currency, part) OBJ.NumericStrings(amount, currency, part))
                     FatoraRep.Parameters("TreeInfo").Value = BuildFatoraPrintTreeInfo(printSnapshot, CurrCurrency, treetype)
                     If OBJ.ToDec(CurrTreeMelsavel) >= 0 Then
                         FatoraRep.Parameters("LblTreeMelsavel").Value = "الرصيد عليكـم عند طباعة الفاتورة : [ " & CurrTreeMelsavel & " ] " & CurrCurrency
@@ -783,7 +783,7 @@ Partial Public Class FrmFatora
                     End If
 
                     If Not ApplySavedInvoiceOutputPolicy(FatoraRep, CurrentReadContext) Then Return
-                    SilaDocumentStateMark.ApplyToReport(FatoraRep, Me)
+                    VelratoDocumentStateMark.ApplyToReport(FatoraRep, Me)
                     FatoraRep.CreateDocument()
                     FatoraRep.PrintingSystem.Document.AutoFitToPagesWidth = 1
                     If Sheet_PrintFatoraDirect = 1 OrElse (IsNothing(e) And Not IsPrintTaslem) Then
@@ -791,7 +791,7 @@ Partial Public Class FrmFatora
                             FatoraRep.PrintingSystem.ShowPrintStatusDialog = False
                             FatoraRep.PrintingSystem.ShowMarginsWarning = False
                             If Not ApplySavedInvoiceOutputPolicy(FatoraRep, CurrentReadContext) Then Return
-                            SilaDocumentStateMark.ApplyToReport(FatoraRep, Me)
+                            VelratoDocumentStateMark.ApplyToReport(FatoraRep, Me)
                             PrintReportGuarded(FatoraRep, DefPrinterName, printSnapshot, CurrentReadContext, "Invoice.DirectPrint")
                         ElseIf e.Button = MouseButtons.Right Then
                             FatoraRep.DisplayName = LblTitel.Text & " رقـم " & printSnapshot.FatoraID
@@ -800,7 +800,7 @@ Partial Public Class FrmFatora
                             FrmReport.HesabNum = printSnapshot.TreeID
                             FrmReport.reciver_number = printSnapshot.MobileNo
                             If Not ApplySavedInvoiceOutputPolicy(FatoraRep, CurrentReadContext) Then Return
-                            SilaDocumentStateMark.ApplyToReport(FatoraRep, Me)
+                            VelratoDocumentStateMark.ApplyToReport(FatoraRep, Me)
                             FatoraRep.CreateDocument()
                             FrmReport.docViewer.DocumentSource = FatoraRep
                             FrmReport.docViewer.Refresh()
@@ -816,7 +816,7 @@ Partial Public Class FrmFatora
                         FrmReport.HesabNum = printSnapshot.TreeID
                         FrmReport.reciver_number = printSnapshot.MobileNo
                         If Not ApplySavedInvoiceOutputPolicy(FatoraRep, CurrentReadContext) Then Return
-                        SilaDocumentStateMark.ApplyToReport(FatoraRep, Me)
+                        VelratoDocumentStateMark.ApplyToReport(FatoraRep, Me)
                         FatoraRep.CreateDocument()
                         FrmReport.docViewer.DocumentSource = FatoraRep
                         FrmReport.docViewer.Refresh()
@@ -1172,7 +1172,7 @@ Partial Public Class FrmFatora
                                 ' and kitchen and bar tickets still print.
                                 Try
                                     If Not ApplySavedInvoiceOutputPolicy(rec, CurrentReadContext) Then Return
-                                    SilaDocumentStateMark.ApplyToReport(rec, Me)
+                                    VelratoDocumentStateMark.ApplyToReport(rec, Me)
                                     If cashierPrintBatch Is Nothing Then
                                         PrintReportGuarded(rec, CasherPrinter, receiptPrintSnapshot, CurrentReadContext, "Invoice.ReceiptPrint")
                                     Else
@@ -1180,7 +1180,7 @@ Partial Public Class FrmFatora
                                     End If
                                 Catch prepareEx As Exception
                                     If cashierPrintBatch Is Nothing Then
-                                        FrmSilaErrorDetails.ShowFailure("تعذر تجهيز الطباعة. راجع المستند وإعدادات الطابعة ثم أعد المحاولة.", prepareEx, "FrmFatora.PrintInvoiceSnapshotAsync", Me)
+                                        FrmVelratoErrorDetails.ShowFailure("تعذر تجهيز الطباعة. راجع المستند وإعدادات الطابعة ثم أعد المحاولة.", prepareEx, "FrmFatora.PrintInvoiceSnapshotAsync", Me)
                                         Return
                                     Else
                                         VelratoFailureDiagnostics.Capture(prepareEx, "Invoice.CashierReceiptPrepare")
@@ -1197,7 +1197,7 @@ Partial Public Class FrmFatora
                                 FrmReport.reciver_number = receiptPrintSnapshot.MobileNo
 
                                 If Not ApplySavedInvoiceOutputPolicy(rec, CurrentReadContext) Then Return
-                                SilaDocumentStateMark.ApplyToReport(rec, Me)
+                                VelratoDocumentStateMark.ApplyToReport(rec, Me)
                                 rec.CreateDocument()
                                 FrmReport.docViewer.DocumentSource = rec
                                 FrmReport.docViewer.Refresh()
@@ -1214,7 +1214,7 @@ Partial Public Class FrmFatora
                             FrmReport.reciver_number = receiptPrintSnapshot.MobileNo
 
                             If Not ApplySavedInvoiceOutputPolicy(rec, CurrentReadContext) Then Return
-                            SilaDocumentStateMark.ApplyToReport(rec, Me)
+                            VelratoDocumentStateMark.ApplyToReport(rec, Me)
                             rec.CreateDocument()
                             FrmReport.docViewer.DocumentSource = rec
                             FrmReport.docViewer.Refresh()
@@ -1427,7 +1427,7 @@ Partial Public Class FrmFatora
                                 Next
                             Catch kitchenEx As Exception
                                 If cashierPrintBatch Is Nothing Then
-                                    FrmSilaErrorDetails.ShowFailure("تعذر تجهيز الطباعة. راجع المستند وإعدادات الطابعة ثم أعد المحاولة.", kitchenEx, "FrmFatora.PrintInvoiceSnapshotAsync", Me)
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر تجهيز الطباعة. راجع المستند وإعدادات الطابعة ثم أعد المحاولة.", kitchenEx, "FrmFatora.PrintInvoiceSnapshotAsync", Me)
                                     Return
                                 End If
                                 VelratoFailureDiagnostics.Capture(kitchenEx, "Invoice.KitchenBarPrepare")

@@ -124,7 +124,7 @@ Partial Public Class FrmFatora
             ' cut at the first "-", so "Name - Code" becomes "Name".
             Dim numberOverride = readContext.NumberFormats.GetOverride(VelratoNumberKind.Amount)
             If numberOverride.HasValue Then
-                Rpt.Parameters("CharTotal").Value = SilaNumberDisplayHooks.AmountWords(readContext.NumberFormats, GetPrintDecimal(DtPr.Rows(0), "CurrFatoraAlsafy", 0D), GetPrintText(readContext.SavedHeaderRow, "__SilaPrintCurrencyName", "").Split("-"c)(0).Trim(), "جزء", Function(amount, curName, partName) OBJ.NumericStrings(amount, curName, partName))
+                Rpt.Parameters("CharTotal").Value = VelratoNumberDisplayHooks.AmountWords(readContext.NumberFormats, GetPrintDecimal(DtPr.Rows(0), "CurrFatoraAlsafy", 0D), GetPrintText(readContext.SavedHeaderRow, "__SilaPrintCurrencyName", "").Split("-"c)(0).Trim(), "جزء", Function(amount, curName, partName) OBJ.NumericStrings(amount, curName, partName))
             Else
                 ' Formatting with n3 and parsing again rounds the amount to three decimals before
                 ' spelling it, e.g. 12.34567 becomes 12.346.
@@ -165,7 +165,7 @@ Partial Public Class FrmFatora
                     Rpt.PrintingSystem.ShowPrintStatusDialog = False
                     Rpt.PrintingSystem.ShowMarginsWarning = False
                     If Not ApplySavedInvoiceOutputPolicy(Rpt, readContext) Then Exit Function
-                    SilaDocumentStateMark.ApplyToReport(Rpt, Me)
+                    VelratoDocumentStateMark.ApplyToReport(Rpt, Me)
                     Rpt.Print(PrinterName)
 
                 ElseIf e.Button = MouseButtons.Right Then
@@ -175,7 +175,7 @@ Partial Public Class FrmFatora
                     FrmReport.HesabNum = GetPrintDecimal(readContext.SavedHeaderRow, "TreeID", 0D)
                     FrmReport.reciver_number = GetPrintText(readContext.SavedHeaderRow, "PrintMobileNo", "")
                     If Not ApplySavedInvoiceOutputPolicy(Rpt, readContext) Then Exit Function
-                    SilaDocumentStateMark.ApplyToReport(Rpt, Me)
+                    VelratoDocumentStateMark.ApplyToReport(Rpt, Me)
                     Rpt.CreateDocument()
                     FrmReport.docViewer.DocumentSource = Rpt
                     FrmReport.docViewer.Refresh()
@@ -191,7 +191,7 @@ Partial Public Class FrmFatora
                 FrmReport.HesabNum = GetPrintDecimal(readContext.SavedHeaderRow, "TreeID", 0D)
                 FrmReport.reciver_number = GetPrintText(readContext.SavedHeaderRow, "PrintMobileNo", "")
                 If Not ApplySavedInvoiceOutputPolicy(Rpt, readContext) Then Exit Function
-                SilaDocumentStateMark.ApplyToReport(Rpt, Me)
+                VelratoDocumentStateMark.ApplyToReport(Rpt, Me)
                 Rpt.CreateDocument()
                 FrmReport.docViewer.DocumentSource = Rpt
                 FrmReport.docViewer.Refresh()

@@ -203,7 +203,7 @@ Partial Public Class FrmFatora
         Catch ex As Exception
             ' No error dialog is shown for a form that is already closing.
             If Not IsDisposed AndAlso Not Disposing Then
-                FrmSilaErrorDetails.ShowFailure("تعذر تحميل وحدات الصنف. تحقق من الاتصال ثم أعد المحاولة.", ex, "FrmFatora.SelectItemUnitAsync", Me, "", "")
+                FrmVelratoErrorDetails.ShowFailure("تعذر تحميل وحدات الصنف. تحقق من الاتصال ثم أعد المحاولة.", ex, "FrmFatora.SelectItemUnitAsync", Me, "", "")
             End If
         Finally
             _unitSelectionActive = False

@@ -1052,7 +1052,7 @@ Partial Public Class FrmFatora
                 ClearItemDetails(False)
                 Exit Function
             End If
-            FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", ex, NameOf(FrmFatora) & ".EnterItemCoreAsync", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", ex, NameOf(FrmFatora) & ".EnterItemCoreAsync", Me, "", "")
             ClearItemDetails(False)
         End Try
     End Function

@@ -128,7 +128,7 @@ Partial Public Class FrmFatora
         If CanWriteJournal() AndAlso OBJ.ToDec(DocumentWait.Text, Nothing) = 1 Then
             If Not String.IsNullOrWhiteSpace(RefreshResult.ErrorMessage) OrElse Not RefreshResult.SchemaReady Then
                 ' Nothing is written on this branch, so the previously stored ratios remain.
-                FrmSilaErrorDetails.ShowFailure("تعذر تجهيز نسب الأصناف؛ بقيت النسب السابقة محفوظة.", New InvalidOperationException(RefreshResult.ErrorMessage), "Invoice.ItemRatios", Me, "", "")
+                FrmVelratoErrorDetails.ShowFailure("تعذر تجهيز نسب الأصناف؛ بقيت النسب السابقة محفوظة.", New InvalidOperationException(RefreshResult.ErrorMessage), "Invoice.ItemRatios", Me, "", "")
             Else
                 Dim Table As DataTable = RefreshResult.Rows
                 Dim InvoiceDraftTool As SilaInvoiceDraftTools
@@ -141,7 +141,7 @@ Partial Public Class FrmFatora
                             ' that fails, the method exits before any change.
                             InvoiceDraftTool = SilaInvoiceDraftTools.OpenWithHeader(JournalContext.ConnectionString, JournalContext.FatoraID, JournalContext.DocumentType, CInt(FormType_Number), RefreshResult.ExpectedSnapshot, GetInvoiceOriginalHeader())
                         Catch ex As Exception
-                            FrmSilaErrorDetails.ShowFailure("تعذر تجهيز نسب المستند المعلق.", ex, "Invoice.ItemRatios", Me, "", "")
+                            FrmVelratoErrorDetails.ShowFailure("تعذر تجهيز نسب المستند المعلق.", ex, "Invoice.ItemRatios", Me, "", "")
                             Exit Function
                         End Try
                         Dim CustomerTreeName = GetCustomerTreeNameForNisbaNote()
@@ -215,7 +215,7 @@ Partial Public Class FrmFatora
                                     SetUserHistory(JournalContext.DocumentType, JournalContext.FatoraID, "إضافة نسبة صنف", History)
                                 Next
                             Catch ex As Exception
-                                FrmSilaErrorDetails.ShowFailure("تعذر تحديث النسب؛ بقيت النسب السابقة محفوظة. أعد قراءة المستند.", ex, "Invoice.ReplaceItemRatios", Me, "", "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر تحديث النسب؛ بقيت النسب السابقة محفوظة. أعد قراءة المستند.", ex, "Invoice.ReplaceItemRatios", Me, "", "")
                             End Try
                         End If
                     End If

@@ -104,11 +104,11 @@ Partial Public Class FrmFatora
                         Dim result As String = Await RunItemEntrySqlBatchAsync(useAsyncIO, batchSqL)
                         ' A failed batch is reported but does not stop the loop, and the history
                         ' entry below is still written.
-                        If result.Trim <> "" Then FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(result), "FrmFatora.UpdateInvoicePricesByRatioAsync", Me, result, "")
+                        If result.Trim <> "" Then FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(result), "FrmFatora.UpdateInvoicePricesByRatioAsync", Me, result, "")
                         Dim sarText = "تعديل سعر الصنف: [ " & focusedItemID & " - " & focusedItemName & " ]  في [ " & operationTitle & " ] رقم: [ " & operationFatoraID & " ]  من: [ " & focusedOldSar & " ] إلى: [ " & row.NewCurrSar & " ]  عند الساعة: " & Now & " "
                         SetUserHistory(operationDocumentType, operationFatoraID, "تعديل سعر الصنف", sarText)
                     Catch ex As Exception
-                        FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", ex, "FrmFatora.UpdateInvoicePricesByRatioAsync", Me, "", "")
+                        FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", ex, "FrmFatora.UpdateInvoicePricesByRatioAsync", Me, "", "")
                     End Try
                 Next
             End If

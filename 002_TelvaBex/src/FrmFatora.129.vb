@@ -78,7 +78,7 @@ Partial Public Class FrmFatora
             ' On failure the line is skipped, so its stock flag, vehicle and barcode resets and
             ' audit entry are not applied.
             If ERR.Trim <> "" Then
-                FrmSilaErrorDetails.ShowFailure("تعذر إكمال الحذف. أعد فتح المستند للتحقق من حالته وصلاحيتك قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmFatora.DeleteSelectedInvoiceItemsAsync", Me, ERR)
+                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال الحذف. أعد فتح المستند للتحقق من حالته وصلاحيتك قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmFatora.DeleteSelectedInvoiceItemsAsync", Me, ERR)
                 Continue For
             End If
 

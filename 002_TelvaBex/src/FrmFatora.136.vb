@@ -127,14 +127,14 @@ Partial Public Class FrmFatora
                 _confirmedProductionQuantity = NewProductionQuantity
                 _confirmedProductionItem = ItemID
                 _productionQuantityPending = False
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تم حفظ كمية الإنتاج وتعذر تحديث العرض بعد الحفظ.", ex, "FrmFatora.ApplyProductionQuantityOnEnterAsync", Me, "تم حفظ كمية الإنتاج وتعذر تحديث العرض بعد الحفظ:" & vbCrLf & ex.Message & vbCrLf & "أعد فتح المذكرة أو أعد قراءتها قبل أي إدخال آخر.", MessageBoxIcon.Warning, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تم حفظ كمية الإنتاج وتعذر تحديث العرض بعد الحفظ.", ex, "FrmFatora.ApplyProductionQuantityOnEnterAsync", Me, "تم حفظ كمية الإنتاج وتعذر تحديث العرض بعد الحفظ:" & vbCrLf & ex.Message & vbCrLf & "أعد فتح المذكرة أو أعد قراءتها قبل أي إدخال آخر.", MessageBoxIcon.Warning, "")
             Else
                 ' Nothing was applied, so the old quantity is shown again.
                 Using BeginProgrammaticUpdate(False)
                     EntajFatoraKmia.Text = OldProductionQuantity.ToString("0.000")
                 End Using
                 _productionQuantityPending = False
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmFatora.ApplyProductionQuantityOnEnterAsync", Me, ex.Message, MessageBoxIcon.Error, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmFatora.ApplyProductionQuantityOnEnterAsync", Me, ex.Message, MessageBoxIcon.Error, "")
                 ' The field is reselected only if the form still shows the same document on the
                 ' same connection and is not being closed. The user may have moved on during the
                 ' await.

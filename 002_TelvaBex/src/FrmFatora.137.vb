@@ -236,7 +236,7 @@ LEFT JOIN (
                 FrmC.ShowDialog()
                 FrmC.Dispose()
             Catch ex As Exception
-                FrmSilaErrorDetails.ShowFailure("تعذر عرض البيانات. أعد فتح الشاشة ثم حاول مرة أخرى.", ex, "FrmFatora.BarShowMelsavel_ItemClick", Me, "", "")
+                FrmVelratoErrorDetails.ShowFailure("تعذر عرض البيانات. أعد فتح الشاشة ثم حاول مرة أخرى.", ex, "FrmFatora.BarShowMelsavel_ItemClick", Me, "", "")
             End Try
         End If
 

@@ -105,7 +105,7 @@ Partial Public Class FrmFatora
                sourceDocumentNumber <> CLng(OBJ.ToDec(FatoraID.Text)) OrElse
                sourceDocumentType <> CLng(DocumentType_Sheet) Then Return
             If Not preview.Success Then
-                FrmSilaErrorDetails.ShowFailure("تعذرت معاينة إعادة ترصيد التكلفة. لم يتغير شيء.",
+                FrmVelratoErrorDetails.ShowFailure("تعذرت معاينة إعادة ترصيد التكلفة. لم يتغير شيء.",
                     New InvalidOperationException(preview.ResultText),
                     "FrmFatora.ItemCostReplayPreview", Me, preview.ResultText, "")
                 Return
@@ -162,7 +162,7 @@ Partial Public Class FrmFatora
                     applied.ResultText, ItemCostReplayCaption, MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذرت إعادة ترصيد التكلفة. أعد فتح المستند للتحقق.", ex,
+            FrmVelratoErrorDetails.ShowFailure("تعذرت إعادة ترصيد التكلفة. أعد فتح المستند للتحقق.", ex,
                 "FrmFatora.ItemCostReplay", Me, "", "")
         Finally
             ' Runs on every exit path, including early Returns and exceptions, so replay can start

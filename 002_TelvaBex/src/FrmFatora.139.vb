@@ -55,7 +55,7 @@ Partial Public Class FrmFatora
                     If ExecuteInvoiceDraftTool(saleFatoraDraft, updateCostSql) Then
                         ERR = ""
                         If ERR.Trim <> "" Then
-                            FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmFatora.BtnSetFatoraItemCost_Click", Me, ERR, "")
+                            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmFatora.BtnSetFatoraItemCost_Click", Me, ERR, "")
                         End If
 
                         Dim HistoryStr As String = "إعادة ترصيد أسعار تكلفة الأصناف في [ " & LblTitel.Text & " ] رقم: [ " & OBJ.ToDec(FatoraID.Text, Nothing) & " ]  عند الساعة: " & Now & " "

@@ -80,7 +80,7 @@ Partial Public Class FrmFatora
                     Return "جارٍ الحفظ"
                 End If
             End If
-            Return SilaDocumentStateMark.CurrentDocumentWord(Me)
+            Return VelratoDocumentStateMark.CurrentDocumentWord(Me)
         End If
     End Function
 

@@ -48,7 +48,7 @@ Partial Public Class FrmFatora
         ' A failure is only reported; the restore below still runs, so the document keeps its own
         ' number, date and IDs.
         If ERR.Trim <> "" Then
-            FrmSilaErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), "FrmFatora.GetFatoraDetailsAsync", Me, ERR, "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), "FrmFatora.GetFatoraDetailsAsync", Me, ERR, "")
         End If
         '-----------------------------------------------------------
         FatoraID.Text = TempBuyData_FatoraID

@@ -105,7 +105,7 @@ Partial Public Class FrmFatora
                 XtraMessageBox.Show(Me, res.Message, "دورة الأوامر", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر تنفيذ أمر الدورة. أعد فتح المستند للتحقق من حالته.", ex,
+            FrmVelratoErrorDetails.ShowFailure("تعذر تنفيذ أمر الدورة. أعد فتح المستند للتحقق من حالته.", ex,
                         "FrmFatora.OrderWorkflowCommand", Me, "", "")
         Finally
             Me.UseWaitCursor = False
@@ -208,7 +208,7 @@ Partial Public Class FrmFatora
         Catch ex As Exception
             ' This Try has no Finally, so the cursor is reset here too.
             Me.UseWaitCursor = False
-            FrmSilaErrorDetails.ShowFailure("تعذر إنشاء المستند من الأمر؛ لم يُحفظ شيء.", ex,
+            FrmVelratoErrorDetails.ShowFailure("تعذر إنشاء المستند من الأمر؛ لم يُحفظ شيء.", ex,
                         "FrmFatora.OrderWorkflowCreate", Me, "", "")
         End Try
         Await RefreshOrderWorkflowStripAsync()

@@ -30,7 +30,7 @@ Partial Public Class FrmFatora
                                currentLinkStopStockAccounting = source.LinkStopStockAccounting
                            End Sub)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر قراءة دفتر الأمر؛ لم يُحفظ شيء.", ex,
+            FrmVelratoErrorDetails.ShowFailure("تعذر قراءة دفتر الأمر؛ لم يُحفظ شيء.", ex,
                 "FrmFatora.OrderWfCreateInvoice", TryCast(owner, Control), "", "")
             Return False
         End Try
@@ -142,7 +142,7 @@ Partial Public Class FrmFatora
         Catch ex As Exception
             ' The exception may skip the resets at 74 and 103, so the cursor is restored here.
             Cursor.Current = Cursors.Default
-            FrmSilaErrorDetails.ShowFailure("تعذر إنشاء الفاتورة من الأمر؛ لم يُحفظ شيء.", ex,
+            FrmVelratoErrorDetails.ShowFailure("تعذر إنشاء الفاتورة من الأمر؛ لم يُحفظ شيء.", ex,
                 "FrmFatora.OrderWfCreateInvoice", TryCast(owner, Control), "", "")
             Return False
         End Try
@@ -159,7 +159,7 @@ Partial Public Class FrmFatora
             UseWaitCursor = True
             workOrderId = Await Task.Run(Function() SilaOrderWorkflowLinkService.GetWorkOrderIdForDoc(connString, sheetName, docId, actor))
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر فتح أمر العمل المرتبط بهذا الأمر.", ex,
+            FrmVelratoErrorDetails.ShowFailure("تعذر فتح أمر العمل المرتبط بهذا الأمر.", ex,
                 "FrmFatora.BtnOrderWfWorkOrder", Me, "", "")
             Exit Sub
         Finally
@@ -218,7 +218,7 @@ Partial Public Class FrmFatora
                                End If
                            End Sub)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر مطابقة المستند مع أمره؛ لم يُعتمد.", ex,
+            FrmVelratoErrorDetails.ShowFailure("تعذر مطابقة المستند مع أمره؛ لم يُعتمد.", ex,
                 "FrmFatora.OrderWorkflowBeforeApprove", Me, "", "")
             Return OrderWfApproveGate.Cancel
         End Try

@@ -51,7 +51,7 @@ Partial Public Class FrmFatora
         Try
             Await Task.Run(Sub() OrderWorkflowGate.MarkHoldForVariance(cs, wfSheet, wfDocument, wfActor, reason))
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("حُفظت الفاتورة معلّقة، وتعذر تعليمها «بانتظار اعتماد الفرق». أعد المحاولة من «اعتماد».", ex, "FrmFatora.OrderWorkflowHold", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("حُفظت الفاتورة معلّقة، وتعذر تعليمها «بانتظار اعتماد الفرق». أعد المحاولة من «اعتماد».", ex, "FrmFatora.OrderWorkflowHold", Me, "", "")
             ' The view is refreshed even when marking fails, so it shows the saved but unmarked
             ' state.
             QueueOrderWorkflowRefresh()

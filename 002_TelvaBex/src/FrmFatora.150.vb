@@ -88,11 +88,11 @@ Partial Public Class FrmFatora
                     FrmReportsDesigner.ApplyLayoutFromXmlBytes(report, layoutBytes)
                     report.Name = RptMarbleWorkOrderSketch.LayoutKey()
                     report.Bind(lineTable, reportHeader)
-                    SilaNumberDisplayHooks.BindOutput(report, New SilaNumberDisplayHooks.OutputContext(numberSnapshot, Nothing, Nothing))
+                    VelratoNumberDisplayHooks.BindOutput(report, New VelratoNumberDisplayHooks.OutputContext(numberSnapshot, Nothing, Nothing))
                     ' The output policy can cancel the print after the report is bound but before
                     ' the document is created.
                     If Not ApplySavedInvoiceOutputPolicy(report, context) Then Return
-                    SilaNumberDisplayHooks.PrepareBound(report)
+                    VelratoNumberDisplayHooks.PrepareBound(report)
                     report.CreateDocument()
                     frm.DocumentTitel = RptMarbleInvoice.ModeCaption(mode) & " رقم "
                     frm.DocumentNo = reportHeader.InvoiceNumber
@@ -108,7 +108,7 @@ Partial Public Class FrmFatora
             ' If the form is already gone, the error is dropped so no dialog is shown from a
             ' closed form.
             If Not IsFatoraFormUnavailableForPrint() Then
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmFatora.PrintMarbleSketchAsync", Me, ex.Message, MessageBoxIcon.Warning, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmFatora.PrintMarbleSketchAsync", Me, ex.Message, MessageBoxIcon.Warning, "")
             End If
         Finally
             If Not lineTable Is Nothing Then lineTable.Dispose()

@@ -88,7 +88,7 @@ Partial Public Class FrmFatora
                     If ProductionItemId <> 0 Then Exit For
                 Next
             Catch ex As Exception
-                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", ex, NameOf(FrmFatora) & ".SetItemCost", FatoraForm, "", "")
+                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", ex, NameOf(FrmFatora) & ".SetItemCost", FatoraForm, "", "")
             End Try
         End Sub
     End Class
@@ -175,7 +175,7 @@ Partial Public Class FrmFatora
                     End If
                 End If
             Catch exSetSar As Exception
-                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", exSetSar, NameOf(FrmFatora) & ".SetSar", FatoraForm, "", "")
+                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", exSetSar, NameOf(FrmFatora) & ".SetSar", FatoraForm, "", "")
             End Try
         End Sub
         Friend Sub RefreshAfterPriceEdit()

@@ -48,7 +48,7 @@ Partial Public Class FrmFatora
                     ' In a vlq run, vnm is still False then, so the Finally treats the run as
                     ' uncommitted.
                     If RES <> "" Then
-                        FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                        FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                         Exit Sub
 
                     End If
@@ -72,7 +72,7 @@ Partial Public Class FrmFatora
                                 {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                 Exit Sub
 
                             End If
@@ -84,7 +84,7 @@ Partial Public Class FrmFatora
                                 {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                 Exit Sub
 
                             End If
@@ -97,7 +97,7 @@ Partial Public Class FrmFatora
                                 {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                 Exit Sub
                             End If
                         End If
@@ -120,7 +120,7 @@ Partial Public Class FrmFatora
                                 {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.SettlementCredit, 0, 0)
                             If RES <> "" Then
-                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                 Exit Sub
                             End If
                         End If
@@ -135,7 +135,7 @@ Partial Public Class FrmFatora
                             {"Del", vlr.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                 Exit Sub
                             End If
 
@@ -176,7 +176,7 @@ Partial Public Class FrmFatora
                             {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostDebit, 0, 0)
                             If RES <> "" Then
-                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                 Exit Sub
                             End If
                         End If
@@ -194,7 +194,7 @@ Partial Public Class FrmFatora
                                 {"Del", vlr.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostCredit, 0, 0)
                                 If RES <> "" Then
-                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                     Exit Sub
                                 End If
                             Else
@@ -210,7 +210,7 @@ Partial Public Class FrmFatora
                                     {"Del", vlr.ToDec(vmd, Nothing)}
                                 }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostCredit, 0, col.StoreID)
                                     If RES <> "" Then
-                                        FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                        FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                         Exit Sub
                                     End If
                                 Next
@@ -257,7 +257,7 @@ Partial Public Class FrmFatora
                                         {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                                     }, {vme}), SilaDataAccess.InvoiceJournalLegRole.NeutralDebit, Row + 2, 0)
                                             If RES <> "" Then
-                                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                                 Exit Sub
                                             End If
                                             ' This credit mirrors the debit above with the same
@@ -271,7 +271,7 @@ Partial Public Class FrmFatora
                                         {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                                     }, {vme}), SilaDataAccess.InvoiceJournalLegRole.NeutralCredit, Row + 2, 0)
                                             If RES <> "" Then
-                                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                                 Exit Sub
                                             End If
                                         End If
@@ -297,7 +297,7 @@ Partial Public Class FrmFatora
                         {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                     }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                         If RES <> "" Then
-                            FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                             Exit Sub
                         End If
 
@@ -321,7 +321,7 @@ Partial Public Class FrmFatora
                                 {"Del", vlr.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostDebit, 0, 0)
                                 If RES <> "" Then
-                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                     Exit Sub
                                 End If
                             Else
@@ -335,7 +335,7 @@ Partial Public Class FrmFatora
                                     {"Del", vlr.ToDec(vmd, Nothing)}
                                 }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostDebit, 0, col.StoreID)
                                     If RES <> "" Then
-                                        FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                        FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                         Exit Sub
                                     End If
                                 Next
@@ -362,7 +362,7 @@ Partial Public Class FrmFatora
                             {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostCredit, 0, 0)
                             If RES <> "" Then
-                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                 Exit Sub
                             End If
                         End If
@@ -375,7 +375,7 @@ Partial Public Class FrmFatora
                             {"Del", vlr.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                 Exit Sub
                             End If
 
@@ -393,7 +393,7 @@ Partial Public Class FrmFatora
                                 {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.SettlementCredit, 0, 0)
                             If RES <> "" Then
-                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                 Exit Sub
                             End If
 
@@ -407,7 +407,7 @@ Partial Public Class FrmFatora
                                 {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.SettlementCredit, 0, 0)
                             If RES <> "" Then
-                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                 Exit Sub
                             End If
 
@@ -421,7 +421,7 @@ Partial Public Class FrmFatora
                                 {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.SettlementCredit, 0, 0)
                             If RES <> "" Then
-                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                 Exit Sub
                             End If
 
@@ -457,7 +457,7 @@ Partial Public Class FrmFatora
                         {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                     }, {vme}), SilaDataAccess.InvoiceJournalLegRole.NeutralDebit, Row + 2, 0)
                                             If RES <> "" Then
-                                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                                 Exit Sub
                                             End If
                                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
@@ -469,7 +469,7 @@ Partial Public Class FrmFatora
                         {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                     }, {vme}), SilaDataAccess.InvoiceJournalLegRole.NeutralCredit, Row + 2, 0)
                                             If RES <> "" Then
-                                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                                 Exit Sub
                                             End If
                                         End If
@@ -497,7 +497,7 @@ Partial Public Class FrmFatora
                             {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                 Exit Sub
                             End If
                             ' The discount account here is vnb, while the vmp = 1 path below uses
@@ -512,7 +512,7 @@ Partial Public Class FrmFatora
                                 {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                     Exit Sub
                                 End If
 
@@ -528,7 +528,7 @@ Partial Public Class FrmFatora
                             {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                 Exit Sub
                             End If
 
@@ -550,7 +550,7 @@ Partial Public Class FrmFatora
                             {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                 Exit Sub
                             End If
 
@@ -566,7 +566,7 @@ Partial Public Class FrmFatora
                                 {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                     Exit Sub
                                 End If
                             End If
@@ -579,7 +579,7 @@ Partial Public Class FrmFatora
                             {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                 Exit Sub
 
                             End If
@@ -597,7 +597,7 @@ Partial Public Class FrmFatora
                             {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                 Exit Sub
 
                             End If
@@ -609,7 +609,7 @@ Partial Public Class FrmFatora
                                 {"Del", vlr.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                     Exit Sub
                                 End If
 
@@ -629,7 +629,7 @@ Partial Public Class FrmFatora
                             {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                 Exit Sub
                             End If
                         ElseIf vmp = 1 Then
@@ -644,7 +644,7 @@ Partial Public Class FrmFatora
                             {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                 Exit Sub
                             End If
 
@@ -656,7 +656,7 @@ Partial Public Class FrmFatora
                                 {"Del", vlr.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                     Exit Sub
                                 End If
 
@@ -676,7 +676,7 @@ Partial Public Class FrmFatora
                             {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                 Exit Sub
                             End If
 
@@ -699,7 +699,7 @@ Partial Public Class FrmFatora
                                 {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                     If RES <> "" Then
-                                        FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                        FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                         Exit Sub
                                     End If
                                 Else
@@ -713,7 +713,7 @@ Partial Public Class FrmFatora
                                     {"Del", vlr.ToDec(vmd, Nothing)}
                                 }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                         If RES <> "" Then
-                                            FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                             Exit Sub
                                         End If
                                     Next
@@ -730,7 +730,7 @@ Partial Public Class FrmFatora
                                     {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                                 }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                     If RES <> "" Then
-                                        FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                        FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                         Exit Sub
                                     End If
 
@@ -744,7 +744,7 @@ Partial Public Class FrmFatora
                                 {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                     Exit Sub
 
                                 End If
@@ -770,7 +770,7 @@ Partial Public Class FrmFatora
                             {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                     Exit Sub
                                 End If
 
@@ -790,7 +790,7 @@ Partial Public Class FrmFatora
                             {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                     Exit Sub
                                 End If
 
@@ -814,7 +814,7 @@ Partial Public Class FrmFatora
                             {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                     Exit Sub
                                 End If
                                 Dim strStorTo As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & vlr.ToDec(vmr, Nothing)
@@ -830,7 +830,7 @@ Partial Public Class FrmFatora
                             {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                     Exit Sub
                                 End If
                             End If
@@ -847,7 +847,7 @@ Partial Public Class FrmFatora
                         {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                     }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                 Exit Sub
 
                             End If
@@ -862,7 +862,7 @@ Partial Public Class FrmFatora
                                 {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                     Exit Sub
                                 End If
                             End If
@@ -882,7 +882,7 @@ Partial Public Class FrmFatora
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
 
                                     If RES <> "" Then
-                                        FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                        FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                         Exit Sub
 
                                     End If
@@ -897,7 +897,7 @@ Partial Public Class FrmFatora
                                     {"Del", vlr.ToDec(vmd, Nothing)}
                                 }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                         If RES <> "" Then
-                                            FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                             Exit Sub
 
                                         End If
@@ -922,7 +922,7 @@ Partial Public Class FrmFatora
                             {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                     Exit Sub
 
                                 End If
@@ -937,7 +937,7 @@ Partial Public Class FrmFatora
                                     {"Del", vlr.ToDec(vmd, Nothing)}
                                 }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                     If RES <> "" Then
-                                        FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                        FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                         Exit Sub
 
                                     End If
@@ -954,7 +954,7 @@ Partial Public Class FrmFatora
                             {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                     Exit Sub
 
                                 End If
@@ -969,7 +969,7 @@ Partial Public Class FrmFatora
                             {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
                                 Exit Sub
                             End If
                         End If
@@ -1077,7 +1077,7 @@ Partial Public Class FrmFatora
                 ' Once vnm is True the journal is already committed. Only a reopen hint is shown,
                 ' and the Finally neither suspends nor restores a draft.
                 If vnm Then
-                    FrmSilaErrorDetails.ShowFailure("تم ترحيل الفاتورة. أعد فتحها لتحديث العرض.", failure, "FrmFatora.SaveTblQaid_FireAndForget", vns, "", "")
+                    FrmVelratoErrorDetails.ShowFailure("تم ترحيل الفاتورة. أعد فتحها لتحديث العرض.", failure, "FrmFatora.SaveTblQaid_FireAndForget", vns, "", "")
 
                 Else
                     ' Before commit, the failure is recorded and turned into the refusal text kept
@@ -1090,7 +1090,7 @@ Partial Public Class FrmFatora
                     ' A vlq run shows nothing here. Its message is built up in vno by the Finally
                     ' instead.
                     If Not vlq Then
-                        FrmSilaErrorDetails.ShowFailureWithSeverity(
+                        FrmVelratoErrorDetails.ShowFailureWithSeverity(
                             vno,
                             failure,
                             "FrmFatora.SaveTblQaid_FireAndForget",

@@ -85,7 +85,7 @@ Partial Public Class FrmFatora
             Catch ex As Exception
                 ' A failed save leaves the fold applied on screen; only the remembered choice is
                 ' lost.
-                FrmSilaErrorDetails.ShowFailureWithSeverity(
+                FrmVelratoErrorDetails.ShowFailureWithSeverity(
                     "تعذر حفظ اختيارك لطيّ اللوح.",
                     ex,
                     "FrmFatora.SetSidePanelFolded", Me,

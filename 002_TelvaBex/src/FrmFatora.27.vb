@@ -291,7 +291,7 @@ Partial Public Class FrmFatora
         ' FailureReported keeps the message to one per read.
         If Not IsCurrentFatoraGridRead(read) OrElse read.FailureReported Then Return
         read.FailureReported = True
-        FrmSilaErrorDetails.ShowFailure("تعذر تحديث إجمالي الفاتورة. أعد تحميل الفاتورة قبل الحفظ، أو انسخ تفاصيل المشكلة لمراجعتها.", ex, "Invoice.DisplayRead", Me, "", "")
+        FrmVelratoErrorDetails.ShowFailure("تعذر تحديث إجمالي الفاتورة. أعد تحميل الفاتورة قبل الحفظ، أو انسخ تفاصيل المشكلة لمراجعتها.", ex, "Invoice.DisplayRead", Me, "", "")
     End Sub
 
     ''' <summary>

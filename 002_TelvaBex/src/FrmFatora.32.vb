@@ -265,7 +265,7 @@ Partial Public Class FrmFatora
             AcceptInvoiceDraftToolSnapshot(draft)
             Return True
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر تجهيز النسب من صافي المستند؛ لم يتم الترحيل.", ex, "Invoice.NetCommissions", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر تجهيز النسب من صافي المستند؛ لم يتم الترحيل.", ex, "Invoice.NetCommissions", Me, "", "")
             Return False
         End Try
     End Function
@@ -298,7 +298,7 @@ Partial Public Class FrmFatora
             is_Dirty = False
             Return True
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر حفظ المسودة؛ بقي المستند مفتوحاً دون ترحيل.", ex, "Invoice.SaveDraft", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر حفظ المسودة؛ بقي المستند مفتوحاً دون ترحيل.", ex, "Invoice.SaveDraft", Me, "", "")
             Return False
         End Try
     End Function

@@ -116,7 +116,7 @@ Partial Public Class FrmFatora
                                     MessageBoxButtons.OK,
                                     MessageBoxIcon.Warning)
                             Else
-                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال الحذف. أعد فتح المستند للتحقق من حالته وصلاحيتك قبل تكرار العملية.", ex, "FrmFatora.BtnDelete_Click", Me, "", "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال الحذف. أعد فتح المستند للتحقق من حالته وصلاحيتك قبل تكرار العملية.", ex, "FrmFatora.BtnDelete_Click", Me, "", "")
                             End If
                             ' Returning here leaves Del and the dirty flags untouched after a
                             ' failed delete.
@@ -151,7 +151,7 @@ Partial Public Class FrmFatora
                                     TreeMelsavel.Text = InvoiceBranchBalanceText()
                                 End Using
                             Catch ex As Exception
-                                FrmSilaErrorDetails.ShowFailure("تم حذف الفاتورة. أعد فتحها لتحديث العرض.", ex, "FrmFatora.BtnDelete_Click", Me, "", "")
+                                FrmVelratoErrorDetails.ShowFailure("تم حذف الفاتورة. أعد فتحها لتحديث العرض.", ex, "FrmFatora.BtnDelete_Click", Me, "", "")
                             End Try
                         End If
                     Else
@@ -161,7 +161,7 @@ Partial Public Class FrmFatora
                         SqlTxt = "UPDATE TblFatora SET Del=1, DeleteUser=" & User & ", DeleteDate='" & Format(Now, "yyyy-MM-dd") & "', DeleteTime='" & Format(Now, "HH:mm:ss") & "' WHERE FatoraID=" & OBJ.ToDec(FatoraID.Text) & "  AND DocumentType=" & DocumentType_Sheet & ""
                         ERR = OBJ.SqlCommand(SqlTxt, False)
                         If Not ERR.Trim = "" Then
-                            FrmSilaErrorDetails.ShowFailure("تعذر إكمال الحذف. أعد فتح المستند للتحقق من حالته وصلاحيتك قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmFatora.BtnDelete_Click", Me, ERR, "")
+                            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال الحذف. أعد فتح المستند للتحقق من حالته وصلاحيتك قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmFatora.BtnDelete_Click", Me, ERR, "")
                             Exit Sub
                         End If
                         ' Errors from both journal updates are joined, so a failure in either one
@@ -169,7 +169,7 @@ Partial Public Class FrmFatora
                         ERR = OBJ.SqlCommand("UPDATE TblQaid SET Del=1 WHERE QaidID=" & OBJ.ToDec(QaidID.Text), False)
                         ERR = ERR & OBJ.SqlCommand("UPDATE TblQaidNo SET Del=1 WHERE QaidID=" & OBJ.ToDec(QaidID.Text), False)
                         If Not ERR.Trim = "" Then
-                            FrmSilaErrorDetails.ShowFailure("تعذر إكمال الحذف. أعد فتح المستند للتحقق من حالته وصلاحيتك قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmFatora.BtnDelete_Click", Me, ERR, "")
+                            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال الحذف. أعد فتح المستند للتحقق من حالته وصلاحيتك قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmFatora.BtnDelete_Click", Me, ERR, "")
                             Exit Sub
                         End If
                         ' Account balances are recomputed from the journal only when the sheet
@@ -277,10 +277,10 @@ Partial Public Class FrmFatora
                                     TFatoraR.PrinterName = CurrentTalabyaPrint
                                     TFatoraR.Parameters("TalabyaNo").Value = OBJ.ToDec(TalabyaID.Text)
                                     TFatoraR.Parameters("Message").Value = "تم حـذف الطلبية"
-                                    SilaDocumentStateMark.ApplyToReport(TFatoraR, Me)
+                                    VelratoDocumentStateMark.ApplyToReport(TFatoraR, Me)
                                     TFatoraR.CreateDocument()
                                     TFatoraR.PrintingSystem.ShowMarginsWarning = True
-                                    SilaDocumentStateMark.ApplyToReport(TFatoraR, Me)
+                                    VelratoDocumentStateMark.ApplyToReport(TFatoraR, Me)
                                     TFatoraR.Print("")
                                     'بعد ما يتم تحديد الاصناف المشتركة نقوم الان بتنفيذ الطلبية وليس الباركود
                                     CurrentGroupPrint += " " & CurrentTalabyaPrint
@@ -293,10 +293,10 @@ Partial Public Class FrmFatora
                                     TFatoraR2.PrinterName = CurrentTalabyaPrint
                                     TFatoraR2.Parameters("TalabyaNo").Value = OBJ.ToDec(TalabyaID.Text)
                                     TFatoraR2.Parameters("Message").Value = "تم حـذف الطلبية"
-                                    SilaDocumentStateMark.ApplyToReport(TFatoraR2, Me)
+                                    VelratoDocumentStateMark.ApplyToReport(TFatoraR2, Me)
                                     TFatoraR2.CreateDocument()
                                     TFatoraR2.PrintingSystem.ShowMarginsWarning = True
-                                    SilaDocumentStateMark.ApplyToReport(TFatoraR2, Me)
+                                    VelratoDocumentStateMark.ApplyToReport(TFatoraR2, Me)
                                     TFatoraR2.Print("")
                                     CurrentGroupPrint += " " & CurrentTalabyaPrint
                                 End If
@@ -319,10 +319,10 @@ Partial Public Class FrmFatora
                                     Tbar.PrinterName = CurrentBarPrint
                                     Tbar.Parameters("TalabyaNo").Value = OBJ.ToDec(TalabyaID.Text)
                                     Tbar.Parameters("Message").Value = "تم حـذف الطلبية"
-                                    SilaDocumentStateMark.ApplyToReport(Tbar, Me)
+                                    VelratoDocumentStateMark.ApplyToReport(Tbar, Me)
                                     Tbar.CreateDocument()
                                     Tbar.PrintingSystem.ShowMarginsWarning = True
-                                    SilaDocumentStateMark.ApplyToReport(Tbar, Me)
+                                    VelratoDocumentStateMark.ApplyToReport(Tbar, Me)
                                     Tbar.Print("")
                                     GroupCurrentPrint += " " & CurrentBarPrint
                                 End If
@@ -332,10 +332,10 @@ Partial Public Class FrmFatora
                                     Tbar.PrinterName = CurrentBarPrint
                                     Tbar.Parameters("TalabyaNo").Value = OBJ.ToDec(TalabyaID.Text)
                                     Tbar.Parameters("Message").Value = "تم حـذف الطلبية"
-                                    SilaDocumentStateMark.ApplyToReport(Tbar, Me)
+                                    VelratoDocumentStateMark.ApplyToReport(Tbar, Me)
                                     Tbar.CreateDocument()
                                     Tbar.PrintingSystem.ShowMarginsWarning = True
-                                    SilaDocumentStateMark.ApplyToReport(Tbar, Me)
+                                    VelratoDocumentStateMark.ApplyToReport(Tbar, Me)
                                     Tbar.Print("")
 
                                     GroupCurrentPrint += " " & CurrentBarPrint

@@ -207,7 +207,7 @@ Partial Public Class FrmFatora
         ERR = RunInvoiceMovementCellSql("DELETE FROM TblFatoraHaraka WHERE IDNumber=" & IDNumber)
         ' On failure nothing else runs: balance, history and grid are left untouched.
         If ERR.Trim <> "" Then
-            FrmSilaErrorDetails.ShowFailure(
+            FrmVelratoErrorDetails.ShowFailure(
                 "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
                 New InvalidOperationException(ERR),
                 "FrmFatora.BtnEntajClearItemDetails_2_Click",

@@ -123,7 +123,7 @@ Partial Public Class FrmFatora
                         VelratoFailureDiagnostics.KnownReasonCode(ERR) = "SILA_SQL_TIMEOUT",
                         CType(New TimeoutException(ERR), Exception),
                         New InvalidOperationException(ERR))
-                    FrmSilaErrorDetails.ShowFailure(
+                    FrmVelratoErrorDetails.ShowFailure(
                         "تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.",
                         loadException,
                         "FrmFatora.FatoraID_KeyDown",

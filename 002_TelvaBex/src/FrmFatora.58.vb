@@ -76,7 +76,7 @@ Partial Public Class FrmFatora
                 FrmReport.ShowDialog()
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر تجهيز الطباعة. راجع المستند وإعدادات الطابعة ثم أعد المحاولة.", ex, "FrmFatora.BtnPrintQRCode_MouseDown", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر تجهيز الطباعة. راجع المستند وإعدادات الطابعة ثم أعد المحاولة.", ex, "FrmFatora.BtnPrintQRCode_MouseDown", Me, "", "")
         End Try
 
     End Sub

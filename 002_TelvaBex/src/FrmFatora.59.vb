@@ -195,7 +195,7 @@ Partial Public Class FrmFatora
                     TelvaBexModule.SetUserHistory(DocumentType_Sheet, OBJ.ToDec(FatoraID.Text), "استرجاع المستند", "استرجاع كمسودة مع تحرير مصادر التكلفة للمراجعة")
                     FatoraID_KeyDown(Nothing, Nothing)
                 Catch ex As Exception
-                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", ex, "FrmFatora.DonDocumentLable_Click", Me, "", "")
+                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", ex, "FrmFatora.DonDocumentLable_Click", Me, "", "")
                 End Try
                 ' The restore branch always exits, even after a failure, so it never continues
                 ' into lock or unlock.
@@ -260,7 +260,7 @@ Partial Public Class FrmFatora
                 ERR = ex.Message
             End Try
             If ERR.Trim <> "" Then
-                FrmSilaErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), "FrmFatora.DonDocumentLable_Click", Me, ERR, "")
+                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), "FrmFatora.DonDocumentLable_Click", Me, ERR, "")
             End If
             Dim MyQaidID2 As Object = OBJ.ToDec(FatoraID.Text)
             SetFatoraBusy(MyQaidID2, 0, True)
@@ -361,7 +361,7 @@ Partial Public Class FrmFatora
             FrmMakhzonHaraka.Dispose()
             FatoraID_KeyDown(Nothing, Nothing)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", ex, "FrmFatora.BarMakhzonHaraka_ItemClick", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", ex, "FrmFatora.BarMakhzonHaraka_ItemClick", Me, "", "")
         End Try
     End Sub
 
@@ -386,7 +386,7 @@ Partial Public Class FrmFatora
             FrmItemHaraka.Dispose()
             FatoraID_KeyDown(Nothing, Nothing)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", ex, "FrmFatora.BarItemHaraka_ItemClick", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", ex, "FrmFatora.BarItemHaraka_ItemClick", Me, "", "")
         End Try
     End Sub
 

@@ -46,7 +46,7 @@ Partial Public Class FrmFatora
             XF.ShowDialog()
             XF.Dispose()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", ex, "FrmFatora.BarItem_ItemClick", Me)
+            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", ex, "FrmFatora.BarItem_ItemClick", Me)
         End Try
     End Sub
 
@@ -62,7 +62,7 @@ Partial Public Class FrmFatora
             Dim TempSlahiaDate As String = GridView1.GetFocusedRowCellDisplayText(colSlahiaDate).ToString.Trim()
 
 
-            TempText2 = "سعر البيع: " & SilaNumberDisplayHooks.LegacyCellText(GridView1, GridView1.FocusedRowHandle, colItemSarPay).ToString.Trim
+            TempText2 = "سعر البيع: " & VelratoNumberDisplayHooks.LegacyCellText(GridView1, GridView1.FocusedRowHandle, colItemSarPay).ToString.Trim
             If GridView1.Columns.ColumnByName(colSlahiaDate.Name).Visible Then
                 If TempSlahiaDate <> "" Then
                     TempText2 &= vbCrLf & "تاريخ الصلاحية: " & GridView1.GetFocusedRowCellDisplayText(colSlahiaDate).ToString.Trim()
@@ -113,7 +113,7 @@ Partial Public Class FrmFatora
             XFRM.ShowDialog(Me)
             XFRM.Dispose()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", ex, "FrmFatora.BarBarcodeCreator_ItemClick", Me)
+            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", ex, "FrmFatora.BarBarcodeCreator_ItemClick", Me)
         End Try
     End Sub
 
@@ -206,7 +206,7 @@ Partial Public Class FrmFatora
                     {"SaveUser", User}
                 })
                 If ERR.Trim() <> "" Then
-                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmFatora.AddToFatoraTempShra", Me, ERR)
+                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmFatora.AddToFatoraTempShra", Me, ERR)
                 Else
                     NewFatoraID = OBJ.ToDec(OBJ.GetMaxID(ReturenedSheetNo, "FatoraID", "WHERE SaveUser=" & User))
                     If DocumentNo.Text.Trim() = "" Then
@@ -224,7 +224,7 @@ Partial Public Class FrmFatora
                         ", Del=0 "
                 ERR = OBJ.AddNewRowWithInvoiceDefaults("TblFatora", FatoraFields)
                 If ERR.Trim() <> "" Then
-                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmFatora.AddToFatoraTempShra", Me, ERR)
+                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmFatora.AddToFatoraTempShra", Me, ERR)
                     Exit Sub
                 End If
             End If
@@ -282,7 +282,7 @@ Partial Public Class FrmFatora
             End If
 
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", ex, "FrmFatora.AddToFatoraTempShra", Me)
+            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", ex, "FrmFatora.AddToFatoraTempShra", Me)
         End Try
     End Sub
 

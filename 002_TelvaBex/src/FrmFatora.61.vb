@@ -138,7 +138,7 @@ Partial Public Class FrmFatora
         Try
             If TmpItemID = 0 Then : Exit Sub : End If
             Dim ID = OBJ.ToDec(TmpItemID)
-            VelratoArchiveLauncher.Open(Me, OBJ.ToDec(88888888), ID, "بيانات صنـف", "item", False,
+            SilaArchiveLauncher.Open(Me, OBJ.ToDec(88888888), ID, "بيانات صنـف", "item", False,
                                       "إضـافـة مـسـتند | " & selectedItemName)
         Catch ex As Exception
             FrmVelratoErrorDetails.ShowFailure("تعذر عرض البيانات. أعد فتح الشاشة ثم حاول مرة أخرى.", ex, "FrmFatora.BarShowItemArsheef_ItemClick", Me, "", "")

@@ -192,7 +192,7 @@ Partial Public Class FrmFatora
                         ' remain.
                         ERR = OBJ.AddFieldRow("TblBarcode", Fields)
                         If ERR <> "" Then
-                            FrmSilaErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), NameOf(FrmFatora) & "." & NameOf(BarCreateHozma_ItemClick), Me, ERR, "")
+                            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), NameOf(FrmFatora) & "." & NameOf(BarCreateHozma_ItemClick), Me, ERR, "")
                             Exit Sub
                         End If
 
@@ -212,7 +212,7 @@ Partial Public Class FrmFatora
                         ' An update failure is reported but the loop carries on, unlike an insert
                         ' failure.
                         If ERR.Trim <> "" Then
-                            FrmSilaErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), NameOf(FrmFatora) & "." & NameOf(BarCreateHozma_ItemClick), Me, ERR, "")
+                            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), NameOf(FrmFatora) & "." & NameOf(BarCreateHozma_ItemClick), Me, ERR, "")
                         End If
 
                         Dim LText = " الطول: " & Altol &
@@ -238,7 +238,7 @@ Partial Public Class FrmFatora
 
         Catch ex As Exception
 
-            FrmSilaErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", ex, NameOf(FrmFatora) & "." & NameOf(BarCreateHozma_ItemClick), Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", ex, NameOf(FrmFatora) & "." & NameOf(BarCreateHozma_ItemClick), Me, "", "")
 
         End Try
     End Sub

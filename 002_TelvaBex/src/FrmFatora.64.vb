@@ -90,7 +90,7 @@ Partial Public Class FrmFatora
                     SerialID.Text = DraftTool.SaveSerial(OBJ.ToDec(SerialID.Text, Nothing), OBJ.ToDec(ItemIDNumber.Text, Nothing), SerialNumber.Text, OBJ.ToDec(SerialKmiaShra.Text, Nothing), OBJ.ToDec(SerialKmiaPay.Text, Nothing)).ToString(Globalization.CultureInfo.InvariantCulture)
                     AcceptInvoiceDraftToolSnapshot(DraftTool)
                 Catch ex As Exception
-                    FrmSilaErrorDetails.ShowFailure("تعذر حفظ الرقم التسلسلي؛ أعد قراءة المستند.", ex, "Invoice.Serial.Save", Me, "", "")
+                    FrmVelratoErrorDetails.ShowFailure("تعذر حفظ الرقم التسلسلي؛ أعد قراءة المستند.", ex, "Invoice.Serial.Save", Me, "", "")
                     Exit Sub
                 End Try
                 Dim X1 As String = "إضافة الرقم التسلسلي: [ " & SerialNumber.Text & " ]  إلى [ " & LblTitel.Text & " ] رقم: [ " & OBJ.ToDec(FatoraID.Text, Nothing) & " ]  عند الساعة:  " & Now & "  "
@@ -101,7 +101,7 @@ Partial Public Class FrmFatora
                     SerialID.Text = DraftTool.SaveSerial(OBJ.ToDec(SerialID.Text, Nothing), OBJ.ToDec(ItemIDNumber.Text, Nothing), SerialNumber.Text, OBJ.ToDec(SerialKmiaShra.Text, Nothing), OBJ.ToDec(SerialKmiaPay.Text, Nothing)).ToString(Globalization.CultureInfo.InvariantCulture)
                     AcceptInvoiceDraftToolSnapshot(DraftTool)
                 Catch ex As Exception
-                    FrmSilaErrorDetails.ShowFailure("تعذر حفظ الرقم التسلسلي؛ أعد قراءة المستند.", ex, "Invoice.Serial.Save", Me, "", "")
+                    FrmVelratoErrorDetails.ShowFailure("تعذر حفظ الرقم التسلسلي؛ أعد قراءة المستند.", ex, "Invoice.Serial.Save", Me, "", "")
                     Exit Sub
                 End Try
                 Dim X1 As String = "تعديل بيانات الرقم التسلسلي: [ " & SerialNumber.Text & " ]  من [ " & LblTitel.Text & " ] رقم: [ " & OBJ.ToDec(FatoraID.Text, Nothing) & " ]  عند الساعة:  " & Now & "  "
@@ -132,7 +132,7 @@ Partial Public Class FrmFatora
             DraftTool.DeleteSerial(OBJ.ToDec(SerialID.Text, Nothing), OBJ.ToDec(ItemIDNumber.Text, Nothing))
             AcceptInvoiceDraftToolSnapshot(DraftTool)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر حذف الرقم التسلسلي؛ أعد قراءة المستند.", ex, "Invoice.Serial.Delete", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر حذف الرقم التسلسلي؛ أعد قراءة المستند.", ex, "Invoice.Serial.Delete", Me, "", "")
             Exit Sub
         End Try
 
@@ -209,7 +209,7 @@ Partial Public Class FrmFatora
                 SerialNumber.Text = ""
                 ERR = OBJ.GetDataRowByQuery("SELECT * FROM TblSerialNumber WHERE SerialID=" & X, XtraTabPageSerialNumber)
                 If ERR <> "" Then
-                    FrmSilaErrorDetails.ShowFailure("تعذر عرض البيانات. أعد فتح الشاشة ثم حاول مرة أخرى.", New InvalidOperationException(ERR), "FrmFatora.GridView6_DoubleClick", Me, ERR, "")
+                    FrmVelratoErrorDetails.ShowFailure("تعذر عرض البيانات. أعد فتح الشاشة ثم حاول مرة أخرى.", New InvalidOperationException(ERR), "FrmFatora.GridView6_DoubleClick", Me, ERR, "")
                 End If
                 Dim ItemHaveSerialNumbers = OBJ.ToDec(GridView1.GetFocusedRowCellDisplayText(colItemHasSerialNumber), Nothing)
                 ' ProceedsX is a different set of form types from Proceeds in the save handler. It

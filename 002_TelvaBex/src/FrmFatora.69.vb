@@ -387,7 +387,7 @@ Partial Public Class FrmFatora
             XtraMessageBox.Show("تم " & CheckOutText & " الخروج بنجاح. المستند ما زال معلقاً.",
                                 "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر حفظ تاريخ الخروج؛ لم تتغير مستندات الحجز.", ex, "Invoice.Checkout", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر حفظ تاريخ الخروج؛ لم تتغير مستندات الحجز.", ex, "Invoice.Checkout", Me, "", "")
         End Try
 
     End Sub

@@ -179,7 +179,7 @@ Partial Public Class FrmFatora
             ' printing and mutation until the invoice is read again.
             _invoiceOrderNeedsReload = result.RequiresReload
             If result.RequiresReload Then SaveStatus.ReportSaveUnknown(operation)
-            FrmSilaErrorDetails.ShowFailure(If(result.RequiresReload, "تعذر تأكيد الحفظ. أعد فتح الفاتورة قبل متابعة العمل.", If(result.ErrorCode = "LINE_ORDER_STALE", "تغيرت بيانات الفاتورة. أعد قراءتها ثم رتب الأسطر.", "لم يُحفظ ترتيب الأسطر. تحقق من صلاحية التعديل وحالة الفاتورة ثم أعد المحاولة.")),
+            FrmVelratoErrorDetails.ShowFailure(If(result.RequiresReload, "تعذر تأكيد الحفظ. أعد فتح الفاتورة قبل متابعة العمل.", If(result.ErrorCode = "LINE_ORDER_STALE", "تغيرت بيانات الفاتورة. أعد قراءتها ثم رتب الأسطر.", "لم يُحفظ ترتيب الأسطر. تحقق من صلاحية التعديل وحالة الفاتورة ثم أعد المحاولة.")),
                 New InvalidOperationException("SILA_INVOICE_" & result.ErrorCode), "FrmFatora.SaveLineOrder", Me, "", "")
             UpdateInvoiceLineOrderCommands()
             Return False

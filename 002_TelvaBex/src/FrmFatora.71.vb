@@ -321,7 +321,7 @@ Partial Public Class FrmFatora
         Catch ex As Exception
             ' The invoice already exists at this point, so a linking failure is shown as a warning
             ' and nothing is undone.
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تم إنشاء الفاتورة، لكن تعذر ربط مسار الطلب بها.", ex, "FrmFatora.LinkOrderPathToConvertedFinalSales", Me, "تم إنشاء الفاتورة، لكن تعذر ربط مسار الطلب بها." & Environment.NewLine & ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تم إنشاء الفاتورة، لكن تعذر ربط مسار الطلب بها.", ex, "FrmFatora.LinkOrderPathToConvertedFinalSales", Me, "تم إنشاء الفاتورة، لكن تعذر ربط مسار الطلب بها." & Environment.NewLine & ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 

@@ -38,7 +38,7 @@ Partial Public Class FrmFatora
                 Catch ex As InvalidOperationException
                     XtraMessageBox.Show(ex.Message, "تصدير إلى سيلا", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Catch ex As Exception
-                    FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر تصدير المستند إلى إكسل.", ex, "FrmFatora.BtnExportSila_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+                    FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر تصدير المستند إلى إكسل.", ex, "FrmFatora.BtnExportSila_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
                 End Try
             End If
         End If
@@ -160,7 +160,7 @@ Partial Public Class FrmFatora
             End Using
             Return True
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmFatora.HandleStoreFinal", Me, ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmFatora.HandleStoreFinal", Me, ex.Message, MessageBoxIcon.Error, "")
             Return True
         End Try
     End Function
@@ -176,7 +176,7 @@ Partial Public Class FrmFatora
             Close()
             Return True
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmFatora.HandleStoreDelete", Me, ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmFatora.HandleStoreDelete", Me, ex.Message, MessageBoxIcon.Error, "")
             Return True
         End Try
     End Function

@@ -144,12 +144,12 @@ Partial Public Class FrmFatora
                 Report.Parameters.Item("RawDiscountNote").Value = " (الإجمالي " & VelratoNumberOutputOnly.Text(printNumberFormat, VelratoNumberKind.Amount, grossTotal, "") & " - الخصم " & VelratoNumberOutputOnly.Text(printNumberFormat, VelratoNumberKind.Amount, discountTotal, "") & ")"
             End If
             Report.Parameters.Item("CharTotal").Value =
-                SilaNumberDisplayHooks.AmountWords(printNumberFormat, productsGrandTotal,
+                VelratoNumberDisplayHooks.AmountWords(printNumberFormat, productsGrandTotal,
                     SysCurrName, "جزء", Function(v, c, p) OBJ.NumericStrings(v, c, p))
         End If
         ' Hooks are bound before PrepareBound and CreateDocument so they apply when the document
         ' is built.
-        SilaNumberDisplayHooks.BindOutput(Report, New SilaNumberDisplayHooks.OutputContext(printNumberFormat, Nothing, Nothing))
+        VelratoNumberDisplayHooks.BindOutput(Report, New VelratoNumberDisplayHooks.OutputContext(printNumberFormat, Nothing, Nothing))
 
         ' The history entry is written before any output, and a failed write cancels the print.
         ' The entry stays even if the user later closes the preview without printing.
@@ -157,7 +157,7 @@ Partial Public Class FrmFatora
             Return False
         End If
         If Not ApplySavedInvoiceOutputPolicy(Report, readContext) Then Return False
-        SilaNumberDisplayHooks.PrepareBound(Report)
+        VelratoNumberDisplayHooks.PrepareBound(Report)
         Report.CreateDocument()
         ' Set after CreateDocument because it applies to the generated document. A value of 1
         ' shrinks content to one page wide.
@@ -272,7 +272,7 @@ Partial Public Class FrmFatora
             End Select
         Catch ex As Exception
             ' Failures are shown in a dialog rather than left to escape the Async Sub.
-            FrmSilaErrorDetails.ShowFailure("تعذر فتح اختصار الصنف.", ex, "Manufacturing.ItemShortcut", Me)
+            FrmVelratoErrorDetails.ShowFailure("تعذر فتح اختصار الصنف.", ex, "Manufacturing.ItemShortcut", Me)
         End Try
     End Sub
 

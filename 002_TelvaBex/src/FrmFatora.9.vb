@@ -279,7 +279,7 @@ Partial Public Class FrmFatora
             End If
             Return True
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                 ex,
                 "FrmFatora.ValidateInvoiceExpenseInputs",
@@ -377,7 +377,7 @@ Partial Public Class FrmFatora
             _expenseManualAmounts.Clear()
             Return True
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر حفظ المصاريف قبل الانتقال.",
                 ex,
                 "FrmFatora.PersistPendingInvoiceExpensesBeforeNavigation",

@@ -125,7 +125,7 @@ Partial Public Class FrmFatora
             Catch ex As Exception
                 entryOutcome = ex.GetType().Name
                 If Not EntryAbandoned() Then
-                    Global.TelvaBex.FrmSilaErrorDetails.ShowFailure(
+                    Global.TelvaBex.FrmVelratoErrorDetails.ShowFailure(
                         "تعذر إكمال العملية. أعد فتح المستند للتحقق من النتيجة قبل تكرارها.",
                         ex, "FrmFatora.RunTrackedUserItemEntryAsync", Me, "", "")
                 End If

@@ -155,7 +155,7 @@ Partial Public Class FrmFatora
             Dim printData As DataTable
             If useCommercial Then
                 printData = SilaMarbleReportProjection.CreateSafeTable(lines, mode, canSeeWages)
-                reportHeader.AmountInWords = SilaNumberDisplayHooks.AmountWords(
+                reportHeader.AmountInWords = VelratoNumberDisplayHooks.AmountWords(
                     numberFormatSnapshot,
                     SilaMarbleReportProjection.Total(printData, "NetAmount"),
                     reportHeader.CurrencyName,
@@ -178,12 +178,12 @@ Partial Public Class FrmFatora
                 If profit IsNot Nothing AndAlso (Not canSeeWages OrElse Not SilaMarbleRuntime.CanViewSalePrices()) Then profit = Nothing
                 rpt.Bind(lines, reportHeader, mode, canSeeWages, If(mode = SilaMarblePrintMode.InternalWorkerPay, profit, Nothing))
                 '' ملاحظة المنطق: يثبت الأرقام التي ظهر تقرير الرخام بها قبل التعاقب.
-                SilaNumberDisplayHooks.BindOutput(rpt,
-                    New SilaNumberDisplayHooks.OutputContext(numberFormatSnapshot, Nothing, Nothing))
+                VelratoNumberDisplayHooks.BindOutput(rpt,
+                    New VelratoNumberDisplayHooks.OutputContext(numberFormatSnapshot, Nothing, Nothing))
                 ' The output policy can veto the report. Exiting here disposes the report and the
                 ' form through Using.
                 If Not ApplySavedInvoiceOutputPolicy(rpt, invoicePrintContext) Then Exit Function
-                SilaNumberDisplayHooks.PrepareBound(rpt)
+                VelratoNumberDisplayHooks.PrepareBound(rpt)
                 rpt.CreateDocument()
                 Frm.DocumentTitel = RptMarbleInvoice.ModeCaption(mode) & " رقم "
                 Frm.DocumentNo = reportHeader.InvoiceNumber
@@ -202,7 +202,7 @@ Partial Public Class FrmFatora
         Catch ex As Exception
             ' No error dialog is shown once the form is no longer usable.
             If Not IsFatoraFormUnavailableForPrint() Then
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmFatora.PrintMarbleAsync", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmFatora.PrintMarbleAsync", Me, ex.Message, MessageBoxIcon.Exclamation, "")
             End If
         Finally
             If lines IsNot Nothing Then lines.Dispose()

@@ -52,7 +52,7 @@ Partial Public Class FrmFatora
         ApplyInvoiceNumericDisplayFormats()
         ' Earlier hooks are disposed so calling this again does not attach the grid twice.
         If _invoiceNumberDisplay IsNot Nothing Then _invoiceNumberDisplay.Dispose()
-        _invoiceNumberDisplay = SilaNumberDisplayHooks.AttachGrid(Me, GridView1, OBJ.SQLconn.ConnectionString, Function() OBJ.SQLconn.ConnectionString, SilaNumberDisplayHooks.InvoiceFields(), Nothing, Nothing)
+        _invoiceNumberDisplay = VelratoNumberDisplayHooks.AttachGrid(Me, GridView1, OBJ.SQLconn.ConnectionString, Function() OBJ.SQLconn.ConnectionString, VelratoNumberDisplayHooks.InvoiceFields(), Nothing, Nothing)
 
         ' Base heights are kept in 96-DPI units so they rescale with DeviceDpi. For example, a 300
         ' px tab at 144 DPI is stored as 200.
@@ -356,7 +356,7 @@ Partial Public Class FrmFatora
                 ExpensePanelHeightWriter.Invoke(heightContext, _expensePreferredHeight96)
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر حفظ ارتفاع تاب المصاريف.", ex, "FrmFatora.InvoiceExpenseSplitterMoved", Me,
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر حفظ ارتفاع تاب المصاريف.", ex, "FrmFatora.InvoiceExpenseSplitterMoved", Me,
                                                         "تعذر حفظ ارتفاع تاب المصاريف: " & ex.Message,
                                                         MessageBoxIcon.Exclamation, "")
         End Try

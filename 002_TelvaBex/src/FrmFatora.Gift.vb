@@ -59,7 +59,7 @@ Partial Public Class FrmFatora
             ' and the failure dialog is not shown.
             If ERR.Trim <> "" Then
                 If Not SmartImportNoteWarning("لم يتم حفظ الصنف المرتبط: " & ERR.Trim()) Then
-                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmFatora.SyncGiftLinesAsync", Me, ERR)
+                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmFatora.SyncGiftLinesAsync", Me, ERR)
                 End If
                 Return ERR
             End If
@@ -147,7 +147,7 @@ Partial Public Class FrmFatora
             If SmartImportNoteWarning("لم يتم حفظ الصنف المرتبط: " & ERR.Trim()) Then
                 Return ERR
             End If
-            FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmFatora.SaveItemCoreAsync", Me, ERR)
+            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmFatora.SaveItemCoreAsync", Me, ERR)
             Return ERR
         End If
 

@@ -134,7 +134,7 @@ Partial Public Class FrmFatoraHaraka
                 BtnSearch_Click(Nothing, Nothing)
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                 ex,
                 "FrmFatoraHaraka.CreateManufacturingDemand",
@@ -179,7 +179,7 @@ Partial Public Class FrmFatoraHaraka
             Dim connectionString As String = TelvaBexModule.OBJ.SQLconn.ConnectionString
             Dim reportNumbers As ISilaNumberCapture = VelratoNumberFormat.Capture(connectionString)
             _reportFooterPresenter.ConfigureCapturedNumbers(reportNumbers, Function() TelvaBexModule.Obj.LCID = 1033)
-            _reportNumberGrid = SilaNumberDisplayHooks.AttachGridCaptured(
+            _reportNumberGrid = VelratoNumberDisplayHooks.AttachGridCaptured(
                 Me,
                 GridView1,
                 connectionString,

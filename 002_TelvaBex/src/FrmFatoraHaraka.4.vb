@@ -62,7 +62,7 @@ Partial Public Class FrmFatoraHaraka
     Private Sub TreeID_KeyDown(sender As Object, e As KeyEventArgs)
         ERR = OBJ.GetDataRowByQuery("SELECT TreeID, ItemName FROM TblItem WHERE TreeID=" & OBJ.ToDec(TreeID.Text), Me)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmFatoraHaraka.TreeID_KeyDown", Me, MessageBoxIcon.Error)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmFatoraHaraka.TreeID_KeyDown", Me, MessageBoxIcon.Error)
             BtnNew_Click(Nothing, Nothing)
             Exit Sub
         End If
@@ -257,7 +257,7 @@ Partial Public Class FrmFatoraHaraka
                 End If
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmFatoraHaraka.GridView1_DoubleClick", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmFatoraHaraka.GridView1_DoubleClick", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 

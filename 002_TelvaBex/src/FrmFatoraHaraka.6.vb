@@ -219,7 +219,7 @@ Partial Public Class FrmFatoraHaraka
             ' logged.
             SetUserHistory(0, 0, "عرض تقرير", "عرض [ " & Text & " ]  عند الساعة: " & Now() & " ")
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("خطـأ في جلب حـركـة الفواتير.", ex, "FrmFatoraHaraka.BtnSearch_Click", Me, "خطـأ في جلب حـركـة الفواتير" & vbCrLf & ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("خطـأ في جلب حـركـة الفواتير.", ex, "FrmFatoraHaraka.BtnSearch_Click", Me, "خطـأ في جلب حـركـة الفواتير" & vbCrLf & ex.Message, MessageBoxIcon.Error, "")
         Finally
             If filterPresentationBusy IsNot Nothing Then filterPresentationBusy.Dispose()
             _reportQueryRunning = False

@@ -157,7 +157,7 @@ Public Class FrmFatoraMasrof
             ' in the dialog.
             FillGrid()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex,
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex,
                                                         "FrmFatoraMasrof.GridView1_DoubleClick", Me,
                                                         ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
@@ -249,7 +249,7 @@ Public Class FrmFatoraMasrof
             ' Cancelling or an error leaves it open.
             Me.Close()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex,
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex,
                                                         "FrmFatoraMasrof.BtnSetFatoraMasrof_Click", Me,
                                                         ex.Message, MessageBoxIcon.Error, "")
         Finally

@@ -210,7 +210,7 @@ Partial Public Class FrmFinalReport
     End Function
 
     Private Sub ShowStatementOutputFailure(ex As Exception)
-        FrmSilaErrorDetails.ShowFailureWithSeverity(
+        FrmVelratoErrorDetails.ShowFailureWithSeverity(
             "تعذّر إعداد التقرير.",
             ex,
             "FrmFinalReport.StatementOutput",

@@ -311,7 +311,7 @@ ORDER BY DocumentDate, QaidID
             End If
 
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmFinalTableFatora.GridView1_DoubleClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmFinalTableFatora.GridView1_DoubleClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
 
     End Sub

@@ -167,10 +167,10 @@ Partial Public Class FrmFinalTableFatora
                 rpt.PrintingSystem.ShowPrintStatusDialog = False
                 rpt.PrintingSystem.ShowMarginsWarning = False
                 Try
-                    SilaNumberDisplayHooks.PrepareBound(rpt)
+                    VelratoNumberDisplayHooks.PrepareBound(rpt)
                     rpt.Print(PrinterName)
                 Catch printEx As Exception
-                    FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", printEx, "FrmFinalTableFatora.BtnPrint_MouseDown", Me, printEx.Message, MessageBoxIcon.Exclamation, "")
+                    FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", printEx, "FrmFinalTableFatora.BtnPrint_MouseDown", Me, printEx.Message, MessageBoxIcon.Exclamation, "")
                     ' A failed print exits here, so the receipt proposal below is not offered.
                     Exit Sub
                 End Try

@@ -98,7 +98,7 @@ Public Class FrmFinancialComparativeImport
             Me.Close()
         Catch ex As Exception
             Me.ImportStatus.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmFinancialComparativeImport.BtnImport_Click", Me, ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmFinancialComparativeImport.BtnImport_Click", Me, ex.Message, MessageBoxIcon.Error, "")
         Finally
             ' Closing the wait form is guarded because showing it may have failed.
             Try

@@ -26,7 +26,7 @@ Partial Public Class FrmFixedAssetCard
             ' A non-empty result does not prove the delete failed. The outcome is reported as
             ' unconfirmed, and the user is told to reread the record before trying again, so a
             ' second delete is not sent blindly.
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", err, "FrmFixedAssetCard.BtnDelete_Click", Me, MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", err, "FrmFixedAssetCard.BtnDelete_Click", Me, MessageBoxIcon.Warning)
             Return
         End If
         ' Inputs are cleared before the list is reloaded so the deleted asset's ID does not stay

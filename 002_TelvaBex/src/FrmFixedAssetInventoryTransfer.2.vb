@@ -133,7 +133,7 @@ Partial Public Class FrmFixedAssetInventoryTransfer
             FendaTraedAssetUiSupport.DecValue(SalvageValue),
             TransferNote.Text)
         If Not result.Success Then
-            FrmSilaErrorDetails.ShowResultFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", result.ErrorMessage, "FrmFixedAssetInventoryTransfer.BtnConvertToAsset_Click", Me, MessageBoxIcon.Exclamation)
+            FrmVelratoErrorDetails.ShowResultFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", result.ErrorMessage, "FrmFixedAssetInventoryTransfer.BtnConvertToAsset_Click", Me, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
 
@@ -155,7 +155,7 @@ Partial Public Class FrmFixedAssetInventoryTransfer
             FendaTraedAssetUiSupport.DateValue(AssetToInventoryDate, DateTime.Today),
             TransferNote.Text)
         If Not result.Success Then
-            FrmSilaErrorDetails.ShowResultFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", result.ErrorMessage, "FrmFixedAssetInventoryTransfer.BtnAssetToInventory_Click", Me, MessageBoxIcon.Exclamation)
+            FrmVelratoErrorDetails.ShowResultFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", result.ErrorMessage, "FrmFixedAssetInventoryTransfer.BtnAssetToInventory_Click", Me, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
 

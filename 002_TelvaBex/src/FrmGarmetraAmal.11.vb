@@ -316,14 +316,14 @@ Partial Public Class FrmGarmetraAmal
                         ' This stays 0 when there are no item rows, matching the earlier fallback.
                         Dim amountCapture As Decimal = Nothing
                         If ds.Tables("Dt1").Rows.Count > 0 Then amountCapture = VelratoNumberOutputOnly.DecimalField(ds.Tables("Dt1").Rows(0), "__Number_CurrFatoraTotal")
-                        rpt.Parameters("CharTotal").Value = SilaNumberDisplayHooks.AmountWords(printNumberSnapshot, amountCapture, SysCurrName, "جزء", Function(v As Decimal, c As String, p As String) OBJ.NumericStrings(v, c, p))
-                        rpt.Parameters("CharTotal_2").Value = SilaNumberDisplayHooks.AmountWords(printNumberSnapshot, __SumMa, SysCurrName, "جزء", Function(v As Decimal, c As String, p As String) OBJ.NumericStrings(v, c, p))
-                        rpt.Parameters("CharTotal_3").Value = SilaNumberDisplayHooks.AmountWords(printNumberSnapshot, __SumMa2, SysCurrName, "جزء", Function(v As Decimal, c As String, p As String) OBJ.NumericStrings(v, c, p))
+                        rpt.Parameters("CharTotal").Value = VelratoNumberDisplayHooks.AmountWords(printNumberSnapshot, amountCapture, SysCurrName, "جزء", Function(v As Decimal, c As String, p As String) OBJ.NumericStrings(v, c, p))
+                        rpt.Parameters("CharTotal_2").Value = VelratoNumberDisplayHooks.AmountWords(printNumberSnapshot, __SumMa, SysCurrName, "جزء", Function(v As Decimal, c As String, p As String) OBJ.NumericStrings(v, c, p))
+                        rpt.Parameters("CharTotal_3").Value = VelratoNumberDisplayHooks.AmountWords(printNumberSnapshot, __SumMa2, SysCurrName, "جزء", Function(v As Decimal, c As String, p As String) OBJ.NumericStrings(v, c, p))
                     End If
                     ' This runs after every parameter is assigned, so the prepared values are the
                     ' final ones.
                     VelratoNumberOutputOnly.Prepare(rpt, printNumberSnapshot, printValues, Nothing)
-                    SilaDocumentStateMark.ApplyToReport(rpt, Me)
+                    VelratoDocumentStateMark.ApplyToReport(rpt, Me)
                     ' A balance that was dropped for an account mismatch, or that is no longer
                     ' current, is hidden rather than printed.
                     If printBalance Is Nothing OrElse Not SilaScopedAccountBalance.IsCurrent(printBalance) Then VelratoCustomerPrintFields.HideUnavailableBalance(rpt)
@@ -427,12 +427,12 @@ Partial Public Class FrmGarmetraAmal
                     If printNumberSnapshot.GetOverride(VelratoNumberKind.Amount) IsNot Nothing Then
                         Dim amountCapture As Decimal = Nothing
                         If ds.Tables("Dt1").Rows.Count > 0 Then amountCapture = VelratoNumberOutputOnly.DecimalField(ds.Tables("Dt1").Rows(0), "__Number_CurrFatoraTotal")
-                        rpt.Parameters("CharTotal").Value = SilaNumberDisplayHooks.AmountWords(printNumberSnapshot, amountCapture, SysCurrName, "جزء", Function(v As Decimal, c As String, p As String) OBJ.NumericStrings(v, c, p))
-                        rpt.Parameters("CharTotal_2").Value = SilaNumberDisplayHooks.AmountWords(printNumberSnapshot, __SumMa, SysCurrName, "جزء", Function(v As Decimal, c As String, p As String) OBJ.NumericStrings(v, c, p))
-                        rpt.Parameters("CharTotal_3").Value = SilaNumberDisplayHooks.AmountWords(printNumberSnapshot, __SumMa2, SysCurrName, "جزء", Function(v As Decimal, c As String, p As String) OBJ.NumericStrings(v, c, p))
+                        rpt.Parameters("CharTotal").Value = VelratoNumberDisplayHooks.AmountWords(printNumberSnapshot, amountCapture, SysCurrName, "جزء", Function(v As Decimal, c As String, p As String) OBJ.NumericStrings(v, c, p))
+                        rpt.Parameters("CharTotal_2").Value = VelratoNumberDisplayHooks.AmountWords(printNumberSnapshot, __SumMa, SysCurrName, "جزء", Function(v As Decimal, c As String, p As String) OBJ.NumericStrings(v, c, p))
+                        rpt.Parameters("CharTotal_3").Value = VelratoNumberDisplayHooks.AmountWords(printNumberSnapshot, __SumMa2, SysCurrName, "جزء", Function(v As Decimal, c As String, p As String) OBJ.NumericStrings(v, c, p))
                     End If
                     VelratoNumberOutputOnly.Prepare(rpt, printNumberSnapshot, printValues, Nothing)
-                    SilaDocumentStateMark.ApplyToReport(rpt, Me)
+                    VelratoDocumentStateMark.ApplyToReport(rpt, Me)
                     If printBalance Is Nothing OrElse Not SilaScopedAccountBalance.IsCurrent(printBalance) Then VelratoCustomerPrintFields.HideUnavailableBalance(rpt)
 
                     rpt.CreateDocument()
@@ -449,7 +449,7 @@ Partial Public Class FrmGarmetraAmal
         Catch ex As Exception
             ' Any failure while querying or building the report is reported here, and the handler
             ' then ends.
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmGarmetraAmal.BtnPrint_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmGarmetraAmal.BtnPrint_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
             Exit Sub
         End Try
 

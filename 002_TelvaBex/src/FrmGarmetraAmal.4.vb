@@ -13,7 +13,7 @@ Partial Public Class FrmGarmetraAmal
     ''' check, so they exist even when the form closes straight after it.
     ''' </summary>
     Private Sub Form_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
-        SilaDocumentStateMark.Attach(Me, GroupControl1, Nothing, DeletedDocumentLable)
+        VelratoDocumentStateMark.Attach(Me, GroupControl1, Nothing, DeletedDocumentLable)
         ' An order is read-only only once it has an ID and its state index is 2 or more; a new
         ' order is never locked.
         VelratoDocumentEditState.AttachWithHint(Me,
@@ -255,14 +255,14 @@ Partial Public Class FrmGarmetraAmal
                 ' The ID is cleared on any failure, so the form never appears to hold an unsaved
                 ' order.
                 GarmetraAmalID.Text = ""
-                FrmSilaErrorDetails.ShowFailureWithSeverity("لم يتم حفظ السجل.", ex, "FrmGarmetraAmal.BtnSave_Click",
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("لم يتم حفظ السجل.", ex, "FrmGarmetraAmal.BtnSave_Click",
                     Me, "لم يتم حفظ السجل" & vbCrLf & ex.Message, MessageBoxIcon.Error, "")
                 Exit Sub
             End Try
             ' A positive identity alone is not success; any error message also fails the save.
             If result.Identity <= 0 OrElse Not String.IsNullOrWhiteSpace(result.ErrorMessage) Then
                 GarmetraAmalID.Text = ""
-                FrmSilaErrorDetails.ShowResultFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.",
+                FrmVelratoErrorDetails.ShowResultFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.",
                     "لم يتم حفظ السجل" & vbCrLf & result.ErrorMessage, "FrmGarmetraAmal.BtnSave_Click", Me, MessageBoxIcon.Error)
                 Exit Sub
             End If
@@ -333,7 +333,7 @@ Partial Public Class FrmGarmetraAmal
                     Dim saveOperation = SaveStatus.BeginOperation()
                     ERR = OBJ.UpdateRowByQuery(updateQuery, Me)
                     If ERR <> "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
                             "لم يتم تعديل السجل" & vbCrLf & ERR, "FrmGarmetraAmal.BtnSave_Click", Me, MessageBoxIcon.Error)
                         Exit Sub
                     End If
@@ -346,7 +346,7 @@ Partial Public Class FrmGarmetraAmal
                         " AND DocumentType=7777 AND SaveUser=" & savedOwner
                     ERR = OBJ.SqlCommand(strSQL, False)
                     If ERR <> "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
                             "لم يتم حفظ السجل" & vbCrLf & ERR, "FrmGarmetraAmal.BtnSave_Click", Me, MessageBoxIcon.Error)
                         Exit Sub
                     End If

@@ -71,7 +71,7 @@ Partial Public Class FrmGarmetraAmal
             Try
                 existingReceipt = VelratoProductionReceiptService.FindReceipt(receiptConn, receiptGarmetraAmalID, receiptEmployeeID)
             Catch ex As Exception
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmGarmetraAmal.BtnGarmetraAmalClose_Click", Me, ex.Message, MessageBoxIcon.Error, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmGarmetraAmal.BtnGarmetraAmalClose_Click", Me, ex.Message, MessageBoxIcon.Error, "")
                 Exit Sub
             End Try
 
@@ -152,7 +152,7 @@ Partial Public Class FrmGarmetraAmal
                     XtraMessageBox.Show("استلام الإنتاج لم يعتمد بعد؛ سيبقى أمر العمل قيد التنفيذ.", "استلام الإنتاج", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
             Catch ex As Exception
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmGarmetraAmal.BtnGarmetraAmalClose_Click", Me, ex.Message, MessageBoxIcon.Error, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmGarmetraAmal.BtnGarmetraAmalClose_Click", Me, ex.Message, MessageBoxIcon.Error, "")
                 Exit Sub
             End Try
         ElseIf GarmetraAmalType.SelectedIndex = 1 Then

@@ -97,7 +97,7 @@ Partial Public Class FrmGarmetraAmal
 
             Return Result.FatoraID
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إنشاء مستند الاستلام: " & ex.Message, ex, "FrmGarmetraAmal.SaveFatora", Me, ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إنشاء مستند الاستلام: " & ex.Message, ex, "FrmGarmetraAmal.SaveFatora", Me, ex.Message, MessageBoxIcon.Error, "")
             Return 0
         End Try
     End Function
@@ -163,7 +163,7 @@ Partial Public Class FrmGarmetraAmal
         ERR += vbCrLf & OBJ.SqlCommand("UPDATE TblStoreItem SET StoreMelsavel=0 WHERE ItemID=" & TempItemID & " AND StoreID=" & OBJ.ToDec(StoreID, Nothing) & "  AND StoreMelsavel IS NULL ", False)
         ' Each SqlCommand result is appended to ERR. The failure dialog appears when ERR holds any
         ' non-blank text.
-        If ERR.Trim <> "" Then FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في تعديل رصـيد الأصنـاف" & vbCrLf & ERR.Trim, "FrmGarmetraAmal.SetItemMelsavel", Me, MessageBoxIcon.Error)
+        If ERR.Trim <> "" Then FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في تعديل رصـيد الأصنـاف" & vbCrLf & ERR.Trim, "FrmGarmetraAmal.SetItemMelsavel", Me, MessageBoxIcon.Error)
         ' Showing and closing the wait form are wrapped separately, so a splash failure never
         ' stops the recalculation.
         Try
@@ -217,7 +217,7 @@ Partial Public Class FrmGarmetraAmal
 
             FatoraTanfez.ShowDialog(Me)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmGarmetraAmal.BarFatoraSarf_ItemClick", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmGarmetraAmal.BarFatoraSarf_ItemClick", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 
@@ -242,7 +242,7 @@ Partial Public Class FrmGarmetraAmal
 
             FatoraTanfez.ShowDialog(Me)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmGarmetraAmal.BarFatoraEstelam_ItemClick", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmGarmetraAmal.BarFatoraEstelam_ItemClick", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 
@@ -274,7 +274,7 @@ Partial Public Class FrmGarmetraAmal
             FatoraTanfez.SelectedTreeCostID = OBJ.ToDec(TreeCostID.Text, Nothing)
             FatoraTanfez.ShowDialog(Me)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmGarmetraAmal.BarFatoraEntaj_ItemClick", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmGarmetraAmal.BarFatoraEntaj_ItemClick", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 

@@ -215,7 +215,7 @@ Partial Public Class FrmGarmetraAmalHaraka
             GarmetraAmal.ShowDialog(Me)
 
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmGarmetraAmalHaraka.GridView1_DoubleClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmGarmetraAmalHaraka.GridView1_DoubleClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 #End Region

@@ -35,7 +35,7 @@ Partial Public Class FrmHarakatAmalyat
             If OBJ.ToDec(xTxtSickNo, Nothing) = 0 Then Exit Sub
             OBJ.GetDataRowByQuery("SELECT SickNo, SickName FROM TblSick WHERE SickNo=" & xTxtSickNo & " AND Del<>1", Me)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmHarakatAmalyat.SickNo_KeyDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmHarakatAmalyat.SickNo_KeyDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
 
     End Sub

@@ -255,7 +255,7 @@ Partial Public Class FrmHarakatKhedma
             OBJ.GetDataRowByQuery("SELECT SickNo, SickName FROM TblSick WHERE SickNo=" & v & " AND Del<>1", Me)
 
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmHarakatKhedma.SickNo_KeyDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmHarakatKhedma.SickNo_KeyDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 

@@ -350,7 +350,7 @@ Public Class FrmHospitalRoom
             ' Stops at the first failure. Lines already written stay written, and the soft-delete
             ' step does not run, so services removed in the editor remain active.
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmHospitalRoom.SaveAttachedServices", Me, MessageBoxIcon.Exclamation)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmHospitalRoom.SaveAttachedServices", Me, MessageBoxIcon.Exclamation)
                 Exit Sub
             End If
 
@@ -373,7 +373,7 @@ Public Class FrmHospitalRoom
         End If
 
         ERR = OBJ.SqlCommand(DeleteQ, False)
-        If ERR <> "" Then FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmHospitalRoom.SaveAttachedServices", Me, MessageBoxIcon.Exclamation)
+        If ERR <> "" Then FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmHospitalRoom.SaveAttachedServices", Me, MessageBoxIcon.Exclamation)
 
     End Sub
 
@@ -525,7 +525,7 @@ Public Class FrmHospitalRoom
                 StatusLabel.Text = "حُفظت الغرفة «" & ItemName.Text.Trim & "» برقم " & RoomNo.Text.Trim & " (" & OBJ.ToDec(RoomCount.Text, Nothing) & " سرير)."
             Else
                 ERR = Result.UserMessage
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbCrLf & ERR, "FrmHospitalRoom.BtnSave_Click", Me, MessageBoxIcon.Error)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbCrLf & ERR, "FrmHospitalRoom.BtnSave_Click", Me, MessageBoxIcon.Error)
             End If
 
         Else
@@ -557,7 +557,7 @@ Public Class FrmHospitalRoom
             ERR = OBJ.SqlCommand(Q, False)
 
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbCrLf & ERR, "FrmHospitalRoom.BtnSave_Click", Me, MessageBoxIcon.Error)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbCrLf & ERR, "FrmHospitalRoom.BtnSave_Click", Me, MessageBoxIcon.Error)
                 Exit Sub
             End If
 
@@ -594,7 +594,7 @@ Public Class FrmHospitalRoom
         ERR = OBJ.SqlCommand(Q, False)
 
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حذف السجل" & vbCrLf & ERR, "FrmHospitalRoom.BtnDelete_Click", Me, MessageBoxIcon.Error)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حذف السجل" & vbCrLf & ERR, "FrmHospitalRoom.BtnDelete_Click", Me, MessageBoxIcon.Error)
             Exit Sub
         End If
 
@@ -696,7 +696,7 @@ Public Class FrmHospitalRoom
                                     " WHERE y.ItemID=" & ItemID.Text, Me)
 
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmHospitalRoom.ItemID_KeyDown", Me, MessageBoxIcon.Error)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmHospitalRoom.ItemID_KeyDown", Me, MessageBoxIcon.Error)
         End If
 
         SkipEvent = False
@@ -765,7 +765,7 @@ Public Class FrmHospitalRoom
             End If
 
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmHospitalRoom.GridView1_KeyDown", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmHospitalRoom.GridView1_KeyDown", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
 
     End Sub

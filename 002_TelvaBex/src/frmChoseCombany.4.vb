@@ -295,9 +295,9 @@ Partial Public Class FrmChoseCombany
                 branchSession = Nothing
             End If
         Catch ex As UnauthorizedAccessException
-            If Not IsDisposed AndAlso Not _selectorClosing Then FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmChoseCombany.OpenCloudCompany", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            If Not IsDisposed AndAlso Not _selectorClosing Then FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmChoseCombany.OpenCloudCompany", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         Catch ex As SilaCloudRequestException
-            If Not IsDisposed AndAlso Not _selectorClosing Then FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmChoseCombany.OpenCloudCompany", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            If Not IsDisposed AndAlso Not _selectorClosing Then FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmChoseCombany.OpenCloudCompany", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         Catch ex As Exception
             If Not IsDisposed AndAlso Not _selectorClosing Then
                 XtraMessageBox.Show(Me,
@@ -369,7 +369,7 @@ Partial Public Class FrmChoseCombany
             adminRequired = True
         Catch ex As Exception
             If Not IsDisposed AndAlso Not _selectorClosing Then
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
 ex, "FrmChoseCombany.CreateCloudCompany", Me, ex.Message, MessageBoxIcon.Exclamation, "")
             End If
         Finally

@@ -184,7 +184,7 @@ Partial Public Class FrmFatora
                     ' With an amount format override, the words follow that format, and
                     ' NumericStrings is passed in as the fallback formatter. The net total is
                     ' always read from the first result row only.
-                    rptFatora.Parameters("CharTotal").Value = SilaNumberDisplayHooks.AmountWords(savedPrintReadContext.NumberFormats,
+                    rptFatora.Parameters("CharTotal").Value = VelratoNumberDisplayHooks.AmountWords(savedPrintReadContext.NumberFormats,
                                                                                                   GetPrintDecimal(Dt.Rows(0), "CurrFatoraAlsafy", 0D),
                                                                                                   Curr_PercentageName,
                                                                                                   "جزء",
@@ -241,7 +241,7 @@ Partial Public Class FrmFatora
                         ' The output policy can veto printing. It must run before the state mark
                         ' is applied and before printing.
                         If Not ApplySavedInvoiceOutputPolicy(rptFatora, savedPrintReadContext) Then Exit Function
-                        SilaDocumentStateMark.ApplyToReport(rptFatora, Me)
+                        VelratoDocumentStateMark.ApplyToReport(rptFatora, Me)
                         rptFatora.Print(PrinterName)
 
                     ElseIf e.Button = MouseButtons.Right Then
@@ -252,7 +252,7 @@ Partial Public Class FrmFatora
                         FrmReport.HesabNum = GetPrintDecimal(savedPrintReadContext.SavedHeaderRow, "TreeID", 0D)
                         FrmReport.reciver_number = GetPrintText(savedPrintReadContext.SavedHeaderRow, "PrintMobileNo", "")
                         If Not ApplySavedInvoiceOutputPolicy(rptFatora, savedPrintReadContext) Then Exit Function
-                        SilaDocumentStateMark.ApplyToReport(rptFatora, Me)
+                        VelratoDocumentStateMark.ApplyToReport(rptFatora, Me)
                         ' The document is generated before it is handed to the viewer, so the
                         ' preview has pages. Output permission is checked again just before the
                         ' dialog opens.
@@ -272,7 +272,7 @@ Partial Public Class FrmFatora
                     FrmReport.HesabNum = GetPrintDecimal(savedPrintReadContext.SavedHeaderRow, "TreeID", 0D)
                     FrmReport.reciver_number = GetPrintText(savedPrintReadContext.SavedHeaderRow, "PrintMobileNo", "")
                     If Not ApplySavedInvoiceOutputPolicy(rptFatora, savedPrintReadContext) Then Exit Function
-                    SilaDocumentStateMark.ApplyToReport(rptFatora, Me)
+                    VelratoDocumentStateMark.ApplyToReport(rptFatora, Me)
                     rptFatora.CreateDocument()
                     FrmReport.docViewer.DocumentSource = rptFatora
                     FrmReport.docViewer.Refresh()
