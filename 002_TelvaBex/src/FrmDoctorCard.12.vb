@@ -1,6 +1,7 @@
 Imports System.Windows
 Imports System.Data.SqlClient
 Imports System.Globalization
+Imports DevExpress.XtraEditors
 
 Partial Public Class FrmDoctorCard
     Inherits DevExpress.XtraEditors.XtraForm

@@ -373,7 +373,7 @@ Public Class FrmDownload
         If SilaClientUpdateChannel.IsSha256Text(ExpectedSha256) Then
             Dim actualHash As String
             Using stream = File.OpenRead(pathValue)
-                Using sha As Security.Cryptography.SHA256 = Security.Cryptography.SHA256.Create()
+                Using sha As System.Security.Cryptography.SHA256 = System.Security.Cryptography.SHA256.Create()
                     actualHash = BitConverter.ToString(sha.ComputeHash(stream)).Replace("-", String.Empty)
                 End Using
             End Using

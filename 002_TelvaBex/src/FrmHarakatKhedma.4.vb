@@ -170,8 +170,8 @@ Partial Public Class FrmHarakatKhedma
 #Region "SaveUserNo"
 
     Private Sub SaveUserName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles SaveUserName.ButtonClick
-        If ZaldaTor.Core.VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            ZaldaTor.Core.VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ' The delete button reuses the Delete-key clearing path. It is marked first so the
             ' Click that follows is swallowed and does not reopen the picker.
             SaveUserName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
@@ -204,7 +204,7 @@ Partial Public Class FrmHarakatKhedma
     Private Sub SaveUserName_Click(sender As Object, e As EventArgs) Handles SaveUserName.Click
         ' This skips the Click raised by the delete button, so clearing does not pop up the
         ' search.
-        If ZaldaTor.Core.VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If SaveUserName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             SaveUserName_ButtonClick(Nothing, Nothing)
         End If
@@ -214,8 +214,8 @@ Partial Public Class FrmHarakatKhedma
 
 #Region "بحث بتحديد اسم الخدمة"
     Private Sub ItemName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles ItemName.ButtonClick
-        If ZaldaTor.Core.VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            ZaldaTor.Core.VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             ItemName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -245,7 +245,7 @@ Partial Public Class FrmHarakatKhedma
         End If
     End Sub
     Private Sub ItemName_Click(sender As Object, e As EventArgs) Handles ItemName.Click
-        If ZaldaTor.Core.VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If ItemName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             ItemName_ButtonClick(Nothing, Nothing)
         End If
@@ -255,8 +255,8 @@ Partial Public Class FrmHarakatKhedma
 
 #Region "بحث بتحديد اسم نوع القسم"
     Private Sub EiadaTypeName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles EiadaTypeName.ButtonClick
-        If ZaldaTor.Core.VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
-            ZaldaTor.Core.VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
+        If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
+            VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
             EiadaTypeName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
@@ -279,7 +279,7 @@ Partial Public Class FrmHarakatKhedma
         End If
     End Sub
     Private Sub EiadaTypeName_Click(sender As Object, e As EventArgs) Handles EiadaTypeName.Click
-        If ZaldaTor.Core.VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
+        If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
         If EiadaTypeName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             EiadaTypeName_ButtonClick(Nothing, Nothing)
         End If

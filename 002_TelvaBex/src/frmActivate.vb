@@ -496,7 +496,7 @@ Public Class frmActivate
             _entryStatus.Text = VelratoCloudRuntime.TrialCaption(
                 VelratoCloudRuntime.Profile.Companies.First(Function(c) c.CompanyId = _cloudCompanyId))
         ElseIf Not CloudEntry Then
-            _entryStatus.Text = If(Not String.IsNullOrWhiteSpace(InitialHint) AndAlso _entryWork.Route = SilaLicenseRoute.None,
+            _entryStatus.Text = If(Not String.IsNullOrWhiteSpace(InitialHint) AndAlso _entryWork.Route = SilaLicenseRoute.NoCompany,
                                    InitialHint,
                                    VelratoActivationRuntime.ActivationStatusCaption(_entryWork))
         End If
@@ -691,7 +691,7 @@ Public Class frmActivate
                 Return
             End If
 
-            If Not VelratoActivationRuntime.IsLegacyCodeUnlinkedOnline(_enteredCode.Trim(), currentFingerprint, Convert.ToString(My.Settings.ApplicationName_).Trim()) Then
+            If Not SilaActivationRuntime.IsLegacyCodeUnlinkedOnline(_enteredCode.Trim(), currentFingerprint, Convert.ToString(My.Settings.ApplicationName_).Trim()) Then
                 ActivationErrorMessage = "هذا الكود مرتبط بجهاز آخر أو باشتراك. تواصل مع سيلا؛ لم يتغير التفعيل الحالي."
                 Return
             End If
@@ -704,7 +704,7 @@ Public Class frmActivate
             ' recovery for this fingerprint succeeds; otherwise it is reported as used on another
             ' device.
             If Sec_Ref.Check_IS_Key_Available(_enteredCode, My.Settings.ApplicationName_) Then
-                If VelratoActivationRuntime.TryRecoverLegacyActivation(_enteredCode.Trim(), currentFingerprint, Convert.ToString(My.Settings.ApplicationName_).Trim(), True) Then
+                If SilaActivationRuntime.TryRecoverLegacyActivation(_enteredCode.Trim(), currentFingerprint, Convert.ToString(My.Settings.ApplicationName_).Trim(), True) Then
                     activeflg = True
                     Return
                 End If
@@ -1185,7 +1185,7 @@ Public Class frmActivate
         If CloudEntry OrElse _cloudBusy OrElse _discoveryBusy OrElse _suspendInProgress OrElse _supportOpening OrElse BackgroundWorker1.IsBusy OrElse Not EntryContextCurrent() Then
             Return
         End If
-        If _entryWork.Route = SilaLicenseRoute.None OrElse _entryWork.Route = SilaLicenseRoute.Unknown Then
+        If _entryWork.Route = SilaLicenseRoute.NoCompany OrElse _entryWork.Route = SilaLicenseRoute.Unknown Then
             _entryStatus.Text = "اختر الشركة ثم اضغط «أصلح هذا الجهاز»."
             Return
         End If
@@ -1227,12 +1227,12 @@ Public Class frmActivate
                     ShowEntryStatus()
                 End If
             Else
-                ' Only Refreshed or Unchanged results reload the status caption. Other results
+                ' Only Success or Unchanged results reload the status caption. Other results
                 ' show just their message.
                 Dim refreshed = Await Task.Run(Function() VelratoActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Manual, 8, _entryWork))
                 If AcceptRefreshedEntryWork(refreshed) Then
                     _entryStatus.Text = refreshed.Message
-                    If refreshed.Status = SilaLicenseRefreshStatus.Refreshed OrElse
+                    If refreshed.Status = SilaLicenseRefreshStatus.Success OrElse
                        refreshed.Status = SilaLicenseRefreshStatus.Unchanged Then
                         ShowEntryStatus()
                     End If
@@ -1297,7 +1297,7 @@ Public Class frmActivate
                 Return
             End If
             If _discovery.Response.Outcome = SilaGroupedOutcome.Grouped Then
-                If work.Route = SilaLicenseRoute.None OrElse work.Route = SilaLicenseRoute.Unknown Then
+                If work.Route = SilaLicenseRoute.NoCompany OrElse work.Route = SilaLicenseRoute.Unknown Then
                     ' No company is selected yet: make sure the subscription's company does not
                     ' already exist locally before offering to create it.
                     Try
@@ -1443,7 +1443,7 @@ Public Class frmActivate
                 ' instead.
                 Dim legacyReplacement = plan.Preflight.ResultCode = "INVALID_KEY" AndAlso
                     (work.Route = SilaLicenseRoute.Legacy OrElse work.Route = SilaLicenseRoute.NoCompany) AndAlso
-                    Await Task.Run(Function() VelratoActivationRuntime.IsLegacyCodeUnlinkedOnline(_enteredCode, VelratoActivationRuntime.GetCurrentDeviceFingerprint(), "TelvaBex"))
+                    Await Task.Run(Function() SilaActivationRuntime.IsLegacyCodeUnlinkedOnline(_enteredCode, VelratoActivationRuntime.GetCurrentDeviceFingerprint(), "TelvaBex"))
                 If legacyReplacement Then
                     ' An unlinked legacy code goes through the ordinary legacy activation.
                     If VelratoActivationRuntime.PeekStoredActivation() AndAlso Not ConfirmActivationReplacement() Then

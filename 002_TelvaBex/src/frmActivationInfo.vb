@@ -219,7 +219,7 @@ Public Class frmActivationInfo
         Dim result = TryCast(e.Result, SilaLicenseRefreshResult)
         If result Is Nothing Then result = RefreshResult
         If result Is Nothing Then result = SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.Error, "تعذر إكمال تحديث الاشتراك. أعد المحاولة لاحقًا؛ التفعيل الحالي محفوظ.", False, Nothing)
-        If result.Status = SilaLicenseRefreshStatus.Updated Then
+        If result.Status = SilaLicenseRefreshStatus.Success Then
             ' Re-snapshot so later comparisons start from the updated modules.
             oldActivaitionModule_Vaule = GlobalVariables.ActivationModule
 
@@ -249,7 +249,7 @@ Public Class frmActivationInfo
 
     Private Sub SimpleButton1_Click(sender As Object, e As EventArgs) Handles SimpleButton1.Click
         ' With no licence route (no company chosen) there is nothing to refresh.
-        If VelratoActivationRuntime.CaptureLicenseWork().Route = LicenseWorkRoute.None Then Return
+        If VelratoActivationRuntime.CaptureLicenseWork().Route = SilaLicenseRoute.NoCompany Then Return
         If _suspendInProgress OrElse VelratoActivationRuntime.IsActivationResetPending OrElse BackgroundWorker1.IsBusy Then Return
 
         ProgressPanel1.Visible = True
@@ -261,7 +261,7 @@ Public Class frmActivationInfo
     End Sub
 
     Private Sub UpdateLicenseStatus()
-        If VelratoActivationRuntime.CaptureLicenseWork().Route = LicenseWorkRoute.None Then
+        If VelratoActivationRuntime.CaptureLicenseWork().Route = SilaLicenseRoute.NoCompany Then
             ' Without a route, status explains what to do and every action stays disabled.
             LBLACTIVATIONSTATUS.Text = If(VelratoActivationRuntime.PeekStoredActivation(), "توجد بيانات تفعيل محفوظة — اختر الشركة للتحقق.", "اختر الشركة أولًا، أو أدخل كود جهاز جديد.")
             SimpleButton1.Enabled = False
@@ -374,7 +374,7 @@ Public Class frmActivationInfo
     End Sub
 
     Private Async Sub BtnSuspend_Click(sender As Object, e As EventArgs) Handles BtnSuspend.Click
-        If VelratoActivationRuntime.CaptureLicenseWork().Route = LicenseWorkRoute.None _
+        If VelratoActivationRuntime.CaptureLicenseWork().Route = SilaLicenseRoute.NoCompany _
                 OrElse _suspendInProgress OrElse BackgroundWorker1.IsBusy Then Return
         ' Set before the first Await so that repeated clicks, the refresh button and closing the
         ' form are all blocked until the confirmation finishes.
