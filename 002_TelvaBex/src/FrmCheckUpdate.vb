@@ -26,7 +26,7 @@ Public Class FrmCheckUpdate
         Try
             ' Team administrators of this product are checked first. They read the public channel
             ' and never reach the licence preparation step below.
-            If SilaUpdateProductPolicy.IsVelratoProduct() AndAlso VelratoClientUpdateChecker.IsVelratoTeamAdministrator() Then
+            If SilaUpdateProductPolicy.IsSilaProduct() AndAlso VelratoClientUpdateChecker.IsVelratoTeamAdministrator() Then
                 Dim versionContent As SilaClientUpdateOffer = VelratoClientUpdateChecker.CheckPublicChannel()
                 If versionContent Is Nothing Then
                     result.ErrorMessage = "تعذر قراءة قناة التحديث. تحقق من الاتصال ثم أعد المحاولة."
@@ -43,7 +43,7 @@ Public Class FrmCheckUpdate
                 Return
             End If
 
-            If SilaUpdateProductPolicy.IsVelratoProduct() Then
+            If SilaUpdateProductPolicy.IsSilaProduct() Then
                 ' A Nothing callback skips licence preparation. A False result stops the check
                 ' with an error. The callback runs on the worker thread.
                 If PrepareLicenseForCheck IsNot Nothing AndAlso Not PrepareLicenseForCheck.Invoke() Then
@@ -136,7 +136,7 @@ Public Class FrmCheckUpdate
             Else
                 ' The no-update message is shown only for this product. Otherwise the window just
                 ' closes.
-                If SilaUpdateProductPolicy.IsVelratoProduct() Then
+                If SilaUpdateProductPolicy.IsSilaProduct() Then
                     XtraMessageBox.Show(Me, "لا يوجد تحديث جديد.", "تحديث نظام أطلس", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
                 Trace.TraceInformation("Manual update check completed without a newer release. AvailableVersion=" & If(result.AvailableVersion Is Nothing, "UNKNOWN", result.AvailableVersion.ToString()))

@@ -155,7 +155,7 @@ Partial Public Class FrmCurrencyEsal
         ' Save runs through FastSaveGate, and CompleteFastSave gets the result. The last argument
         ' is the message shown if the save fails.
         FastSaveGate.Run(Of VelratoReceiptFastSaveResult)(
-            Function() VelratoReceiptFastSave.Save(saveRequest),
+            Function() VelratoReceiptFastSave.Commit(saveRequest),
             Sub(result)
                 CompleteFastSave(result, TextComment)
             End Sub,

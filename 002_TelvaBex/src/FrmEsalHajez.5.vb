@@ -134,7 +134,7 @@ Partial Public Class FrmEsalHajez
         ' The operation is begun before dispatch, and CompleteFastSave reports the saved state
         ' against this same token.
         _fastSaveStatusOperation = SaveStatus.BeginOperation()
-        FastSaveGate.Run(Function() VelratoReceiptFastSave.Save(request),
+        FastSaveGate.Run(Function() VelratoReceiptFastSave.Commit(request),
                          Sub(result) CompleteFastSave(result, esalInfo, hadEvent),
                          Nothing,
                          "لم يتم حفظ السجل")

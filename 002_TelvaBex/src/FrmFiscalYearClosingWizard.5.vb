@@ -24,7 +24,7 @@ Partial Public Class FrmFiscalYearClosingWizard
                 Try
                     ' Analysis runs off the UI thread; its exception is captured so the serial
                     ' check below still decides whether to report it.
-                    result = Await Task.Run(Function() VelratoFiscalYearClosingService.Analyze(request))
+                    result = Await Task.Run(Function() SilaFiscalYearClosingService.Analyze(request))
                 Catch ex As Exception
                     analysisError = ex
                 End Try

@@ -15,7 +15,7 @@ Partial Public Class FrmFiscalYearClosingWizard
             SetBusy(True)
             ' The service call runs off the UI thread. After Await, execution returns to the UI
             ' thread, so the result can be shown on form controls.
-            Dim result = Await Task.Run(Function() VelratoFiscalYearClosingService.RealignLastRollover(Nothing))
+            Dim result = Await Task.Run(Function() SilaFiscalYearClosingService.RealignLastRollover(Nothing))
             ShowClosingResult(result, "مطابقة الافتتاح مع الأرشيف", False)
         Catch ex As Exception
             ShowTechnicalFailure("مطابقة الافتتاح مع الأرشيف", ex.Message)
@@ -37,7 +37,7 @@ Partial Public Class FrmFiscalYearClosingWizard
         End Using
         Try
             SetBusy(True)
-            Dim result = Await Task.Run(Function() VelratoFiscalYearClosingService.ReopenArchivedYear(ArchiveName.Trim(), Reason.Trim()))
+            Dim result = Await Task.Run(Function() SilaFiscalYearClosingService.ReopenArchivedYear(ArchiveName.Trim(), Reason.Trim()))
             ShowClosingResult(result, "إعادة فتح سنة مؤرشفة", False)
         Catch ex As Exception
             ShowTechnicalFailure("إعادة فتح سنة مؤرشفة", ex.Message)
@@ -55,7 +55,7 @@ Partial Public Class FrmFiscalYearClosingWizard
         End Using
         Try
             SetBusy(True)
-            Dim result = Await Task.Run(Function() VelratoFiscalYearClosingService.BuildPriorYearAdjustment(RolloverID, ApprovedIssueID))
+            Dim result = Await Task.Run(Function() SilaFiscalYearClosingService.BuildPriorYearAdjustment(RolloverID, ApprovedIssueID))
             Dim message = result.Message
             ' The adjustment number and affected-account count are appended only when an
             ' adjustment was actually created, meaning its ID is above zero.
@@ -81,7 +81,7 @@ Partial Public Class FrmFiscalYearClosingWizard
         End Using
         Try
             SetBusy(True)
-            Dim result = Await Task.Run(Function() VelratoFiscalYearClosingService.PostPriorYearAdjustment(AdjustmentID))
+            Dim result = Await Task.Run(Function() SilaFiscalYearClosingService.PostPriorYearAdjustment(AdjustmentID))
             SetStatus("اعتماد قيد التصحيح — " & result.Message, If(result.Success, Color.DarkGreen, Color.Maroon))
             XtraMessageBox.Show(If(result.Success, "تم اعتماد قيد التصحيح. راجع التفاصيل في المعالج.", "تعذر اعتماد قيد التصحيح. راجع التفاصيل في المعالج."), "اعتماد قيد التصحيح", MessageBoxButtons.OK, If(result.Success, MessageBoxIcon.Information, MessageBoxIcon.Warning))
         Catch ex As Exception
