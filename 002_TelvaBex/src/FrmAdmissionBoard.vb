@@ -65,7 +65,7 @@ Public Class FrmAdmissionBoard
         view.OptionsCustomization.AllowGroup = False
         view.OptionsSelection.EnableAppearanceFocusedCell = False
         view.RowHeight = 28
-        For Each appearance In {view.Appearance.HeaderPanel, view.Appearance.Row}
+        For Each appearance As DevExpress.Utils.AppearanceObject In {view.Appearance.HeaderPanel, view.Appearance.Row}
             appearance.Options.UseTextOptions = True
             appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
             appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
@@ -82,7 +82,7 @@ Public Class FrmAdmissionBoard
         ' Columns can shrink to 50 px, or to their own width when that is smaller, e.g. 45 stays
         ' 45.
         column.MinWidth = Math.Min(width, 50)
-        For Each appearance In {column.AppearanceHeader, column.AppearanceCell}
+        For Each appearance As DevExpress.Utils.AppearanceObject In {column.AppearanceHeader, column.AppearanceCell}
             appearance.Options.UseTextOptions = True
             appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
             appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center

@@ -145,7 +145,7 @@ Partial Public Class FrmAlamalyat
         column.OptionsColumn.AllowMove = False
         column.OptionsColumn.AllowSort = DevExpress.Utils.DefaultBoolean.False
 
-        For Each appearance In New AppearanceObject() {column.AppearanceHeader, column.AppearanceCell}
+        For Each appearance As DevExpress.Utils.AppearanceObject In New AppearanceObject() {column.AppearanceHeader, column.AppearanceCell}
             appearance.Options.UseTextOptions = True
             appearance.TextOptions.HAlignment = HorzAlignment.Center
             appearance.TextOptions.VAlignment = VertAlignment.Center

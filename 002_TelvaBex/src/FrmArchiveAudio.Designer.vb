@@ -65,7 +65,7 @@ Partial Class FrmArchiveAudio
 
         Dim controls As New TableLayoutPanel() With {.Dock = DockStyle.Fill, .ColumnCount = 1,
             .RowCount = 8, .AutoScroll = True, .Padding = New Padding(16)}
-        For Each height In {64, 40, 42, 22, 48, 42, 70, 210}
+        For Each height As Integer In {64, 40, 42, 22, 48, 42, 70, 210}
             controls.RowStyles.Add(New RowStyle(SizeType.Absolute, height))
         Next
         '

@@ -42,7 +42,7 @@ Public Class FrmCloudTrial
                 root.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 100F))
                 ' A height of -1 marks the row that takes the remaining space; the others are
                 ' fixed pixels.
-                For Each height In {80, 44, 44, -1, 44}
+                For Each height As Integer In {80, 44, 44, -1, 44}
                     root.RowStyles.Add(New RowStyle(If(height < 0, SizeType.Percent, SizeType.Absolute), If(height < 0, 100, height)))
                 Next
                 root.Controls.Add(SilaEntryDialogLayout.Header("بيانات دخول شركتك", "اسم الدخول: " & customer, Nothing, Nothing), 0, 0)
@@ -294,7 +294,7 @@ Public Class FrmCloudTrial
                 form.IconOptions.Image = My.Resources.OS_png
                 Dim root = New TableLayoutPanel() With {.Dock = DockStyle.Fill, .Padding = New Padding(16), .ColumnCount = 1, .RowCount = 4}
                 root.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 100F))
-                For Each height In {80, 44, -1, 44}
+                For Each height As Integer In {80, 44, -1, 44}
                     root.RowStyles.Add(New RowStyle(If(height < 0, SizeType.Percent, SizeType.Absolute), If(height < 0, 100, height)))
                 Next
                 root.Controls.Add(SilaEntryDialogLayout.Header("سبق استخدام التجربة على هذا الجهاز",

@@ -45,7 +45,7 @@ Partial Class FrmCloudTrialPhoneVerification
         Dim phoneActions As System.Windows.Forms.TableLayoutPanel
         Dim actionsLayout As System.Windows.Forms.TableLayoutPanel
         Dim preparedCancel As DevExpress.XtraEditors.SimpleButton
-        For Each height In New Integer() {72, 44, 44, 44, -1, 44}
+        For Each height As Integer In New Integer() {72, 44, 44, 44, -1, 44}
             layout.RowStyles.Add(New System.Windows.Forms.RowStyle(If(height < 0,
                                                                            System.Windows.Forms.SizeType.Percent,
                                                                            System.Windows.Forms.SizeType.Absolute),

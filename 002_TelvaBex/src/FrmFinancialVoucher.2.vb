@@ -108,7 +108,7 @@ Partial Class FrmFinancialVoucher
 
         ' Both the view-level and the column-level appearances are set, so the centring holds
         ' wherever the column settings are not used.
-        For Each appearance In appearances
+        For Each appearance As DevExpress.Utils.AppearanceObject In appearances
             appearance.Options.UseTextOptions = True
             appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
             appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
@@ -123,7 +123,7 @@ Partial Class FrmFinancialVoucher
                 column.AppearanceCell
             }
 
-            For Each appearance In columnAppearances
+            For Each appearance As DevExpress.Utils.AppearanceObject In columnAppearances
                 appearance.Options.UseTextOptions = True
                 appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
                 appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center

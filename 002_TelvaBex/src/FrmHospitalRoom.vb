@@ -997,7 +997,7 @@ Public Class FrmHospitalRoom
         column.MinWidth = System.Math.Min(width, 55)
         column.OptionsColumn.AllowFocus = False
         column.OptionsColumn.ReadOnly = True
-        For Each appearance In New DevExpress.Utils.AppearanceObject() {column.AppearanceHeader, column.AppearanceCell}
+        For Each appearance As DevExpress.Utils.AppearanceObject In New DevExpress.Utils.AppearanceObject() {column.AppearanceHeader, column.AppearanceCell}
             appearance.Options.UseTextOptions = True
             appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
             appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
