@@ -102,7 +102,7 @@ Partial Public Class FrmCurrencyEsal
                 XtraMessageBox.Show("الرجاء التأكد من قيمة الإيصـال, القيمة غير متوازنة", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation) : Return
             End If
 
-            If Not SilaDimensionUi.EnsureRequiredProjectForAny(RuleTreeIdMa(), RuleTreeIdDa(), ProjectID, ProjectName, ProjectItemID) Then Return
+            If Not SilaDimensionUi.EnsureRequiredProjectForAny(New Long() {RuleTreeIdMa(), RuleTreeIdDa()}, ProjectID, ProjectName, ProjectItemID) Then Return
             If Not SilaDimensionUi.ConfirmProjectItemBudget(Me, ProjectItemID, RuleTreeIdMa(), RuleTreeIdDa(), OBJ.ToDec(EsalAlQema_ma.Text), 0D, OBJ.ToDec(DocumentType_Sheet), OBJ.ToDec(EsalID.Text)) Then Return
             ' When cost centres are required and either side is missing, users without access to
             ' cost centres, or without the change right, are stopped. Others may open the picker,

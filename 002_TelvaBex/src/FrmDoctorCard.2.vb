@@ -75,7 +75,7 @@ Partial Public Class FrmDoctorCard
     Private ActiveSpecialtyModules As New List(Of String)
     Private AdmissionGuidance As String = ""
     Private HistoryPhysicalBaseline As String = ""
-    Private ReadOnly MedicalEditorCache As New Dictionary(Of String, Control)(StringComparer.Ordinal)
+    Private ReadOnly MedicalEditorCache As New Dictionary(Of String, System.Windows.Forms.Control)(StringComparer.Ordinal)
     Private Skip_Event As Boolean = False
     Private WaitdDt As New DataTable
     Private MedicalSuggestionEventsHooked As Boolean = False
