@@ -89,11 +89,11 @@ Partial Public Class FrmChoseCombany
             Return
         End If
         AnyButton_Click(Nothing, Nothing)
-        Select Case SilaActivationRuntime.CaptureLicenseWork().Route
-            Case SilaActivationRoute.LocalOpen
+        Select Case VelratoActivationRuntime.CaptureLicenseWork().Route
+            Case SilaLicenseRoute.Legacy
                 ' A stored activation only shows the info dialog. The activate form is offered
                 ' only when there is none.
-                If SilaActivationRuntime.PeekStoredActivation() Then
+                If VelratoActivationRuntime.PeekStoredActivation() Then
                     Using activationInfo As New frmActivationInfo()
                         activationInfo.ShowDialog(Me)
                     End Using
@@ -109,12 +109,12 @@ Partial Public Class FrmChoseCombany
                 End Using
                 Return
         End Select
-        Dim initialization = SilaActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
-        Dim bindingStatus = SilaActivationRuntime.LocalDeviceBindingStatus
+        Dim initialization = VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
+        Dim bindingStatus = VelratoActivationRuntime.LocalDeviceBindingStatus
         ' A pending reset always shows the info dialog. A missing or unverified device binding
         ' also shows it, unless the status is ActivationRequired or LoadFailed. In those two cases
         ' the binding status is ignored and the switch below decides.
-        If SilaActivationRuntime.IsActivationResetPending OrElse
+        If VelratoActivationRuntime.IsActivationResetPending OrElse
            (initialization.Status <> SilaLocalLicenseInitializationStatus.ActivationRequired _
             AndAlso initialization.Status <> SilaLocalLicenseInitializationStatus.LoadFailed _
             AndAlso (bindingStatus = SilaDeviceBindingStatus.MissingDevice _
@@ -166,15 +166,15 @@ Partial Public Class FrmChoseCombany
                     BtnNewDB_Click(Nothing, Nothing)
                     Return
                 End If
-                Dim captureAfterDialog = SilaActivationRuntime.CaptureLicenseWork()
+                Dim captureAfterDialog = VelratoActivationRuntime.CaptureLicenseWork()
                 ' If the dialog moved the licence onto the local-open route, nothing more is
                 ' needed here.
-                If captureAfterDialog.Route = SilaActivationRoute.LocalOpen Then
+                If captureAfterDialog.Route = SilaLicenseRoute.Legacy Then
                     Return
                 End If
                 ' This is a second initialization after the dialog. A reset shows the info dialog,
                 ' and any other status with a message shows it as a warning.
-                initialization = SilaActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
+                initialization = VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
                 If initialization.Status = SilaLocalLicenseInitializationStatus.ActivationReset Then
                     Using activationInfo As New frmActivationInfo()
                         activationInfo.ShowDialog(Me)
