@@ -68,7 +68,7 @@ Partial Public Class FrmChoseCombany
 
         ' HideSelectionRow gets the same colours, so the chosen company stays highlighted after
         ' the grid loses focus.
-        For Each appearance In {
+        For Each appearance As DevExpress.Utils.AppearanceObject In {
         GridView1.Appearance.FocusedRow,
         GridView1.Appearance.SelectedRow,
         GridView1.Appearance.HideSelectionRow

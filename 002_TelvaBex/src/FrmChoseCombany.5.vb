@@ -87,7 +87,7 @@ Partial Public Class FrmChoseCombany
     Private Async Sub GridView1_DoubleClick(sender As Object, e As EventArgs) Handles GridView1.DoubleClick
         ' The grid is disabled while a refresh runs, so double-clicks are ignored then.
         If _selectorClosing OrElse Not GridControl1.Enabled Then Exit Sub
-        If SilaCloudRuntime.IsOnline Then
+        If VelratoCloudRuntime.IsOnline Then
             OpenCloudCompany()
             Exit Sub
         End If
@@ -99,7 +99,7 @@ Partial Public Class FrmChoseCombany
     End Sub
 
     Private Async Function OpenResidentCompany(selectedDatabaseName As String, selectedCompanyName As String, automatic As Boolean) As Task(Of Boolean)
-        If SilaCloudRuntime.IsOnline Then Return False
+        If VelratoCloudRuntime.IsOnline Then Return False
         Try
             If String.IsNullOrWhiteSpace(selectedDatabaseName) Then Return False
             Dim connectionProfile = New SilaStartupConnectionProfile(VelratoConnectionSettings.server_name, VelratoConnectionSettings.name_sa, VelratoConnectionSettings.pas_sa, VelratoConnectionSettings.Company_db, False)
@@ -132,7 +132,7 @@ Partial Public Class FrmChoseCombany
         ' The logo and the cancel run before this guard, so they happen even while a refresh or
         ' cloud load is busy.
         If _refreshingCompanies OrElse _cloudLoading OrElse _cloudOpening Then Exit Sub
-        If SilaCloudRuntime.IsOnline Then
+        If VelratoCloudRuntime.IsOnline Then
             RefreshCloudCompanies(False)
             Exit Sub
         End If
@@ -147,7 +147,7 @@ Partial Public Class FrmChoseCombany
             Dim loadResult = Await Task.Run(Function() LoadCompanyRegistryRows(refreshConnectionString))
             ' Drops the result if the form closed, went online, or the registry settings changed
             ' during the load.
-            If IsDisposed OrElse _selectorClosing OrElse SilaCloudRuntime.IsOnline OrElse refreshConnectionString <> BuildCompanyRegistryConnectionString() Then Exit Sub
+            If IsDisposed OrElse _selectorClosing OrElse VelratoCloudRuntime.IsOnline OrElse refreshConnectionString <> BuildCompanyRegistryConnectionString() Then Exit Sub
             ApplyCompanyRegistryLoadResult(loadResult, False)
             If loadResult.IsSuccess Then
                 ResidentStartupStatus.Text = "تم تحديث قائمة الشركات."

@@ -31,7 +31,7 @@ Partial Friend NotInheritable Class fer
                 Using tran As SqlTransaction = conn.BeginTransaction(IsolationLevel.Serializable)
                     SilaPermissionPriorPolicyStore.LockCompanyForRead(conn, tran)
                     ' A changed source binding or permission generation makes the request stale.
-                    If SilaPermissionPriorPolicyStore.ReadSourceBinding(conn, tran) <> atwn.SourceBinding OrElse SilaPermissionEvaluator.GenerationForReader(atwo, atwn.Actor) <> atwn.Generation Then
+                    If VelratoPermissionPriorPolicyStore.ReadSourceBinding(conn, tran) <> atwn.SourceBinding OrElse SilaPermissionEvaluator.GenerationForReader(atwo, atwn.Actor) <> atwn.Generation Then
                         Return result
                     End If
                     Using cmd As New SqlCommand() With {.Connection = conn, .Transaction = tran}

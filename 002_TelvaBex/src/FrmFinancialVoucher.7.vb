@@ -209,7 +209,7 @@ Partial Public Class FrmFinancialVoucher
         Try
             ' Auto-save only checks for an open shift. Unlike an explicit save, it never prompts
             ' to open one.
-            If SilaShiftService.IsCurrentUserShiftEmployee() AndAlso SilaShiftService.GetOpenShiftID(-1) = 0 Then
+            If VelratoShiftService.IsCurrentUserShiftEmployee() AndAlso VelratoShiftService.GetOpenShiftID(-1) = 0 Then
                 StatusLabel.Text = "افتح الوردية ليُحفظ السند تلقائيًا."
                 Return False
             End If
@@ -305,7 +305,7 @@ Partial Public Class FrmFinancialVoucher
                 ShowRefusal(amountProblem)
                 Return
             End If
-            If SilaShiftService.EnsureFinancialShift(Me) < 0 Then
+            If VelratoShiftService.EnsureFinancialShift(Me) < 0 Then
                 StatusLabel.Text = "الحفظ يحتاج وردية مفتوحة؛ لم يُحفظ شيء."
                 Return
             End If

@@ -31,12 +31,12 @@ Partial Public Class FrmChoseCombany
     End Sub
 
     Private Sub ApplySelectorProductCaption()
-        Dim selectorName As String = If(SilaCloudRuntime.SupportsOnline, "سيلا ERP", "ASAS ERP")
+        Dim selectorName As String = If(VelratoCloudRuntime.SupportsOnline, "سيلا ERP", "ASAS ERP")
         Text = selectorName & " — الشركات"
         UpdateSelectorHeading()
         ' When offline, the footer text and cloud button are overwritten here. When online,
         ' neither is touched, so they keep whatever state they already had.
-        If Not SilaCloudRuntime.SupportsOnline Then
+        If Not VelratoCloudRuntime.SupportsOnline Then
             lbllogo.Text = "© " & Now.Year & " Contoso Software. All Rights Reserved"
             BtnCloudClients.Visible = False
         End If
@@ -84,7 +84,7 @@ Partial Public Class FrmChoseCombany
         ShowSelectorLogo()
         ' An online session goes straight to cloud promotion and never reaches the local licence
         ' handling below.
-        If SilaCloudRuntime.IsOnline Then
+        If VelratoCloudRuntime.IsOnline Then
             PromoteCloudCompany()
             Return
         End If
@@ -271,7 +271,7 @@ Partial Public Class FrmChoseCombany
         Dim branchSession As SqlConnectISP = Nothing
         ' The version is captured before any await so that a change of activation context during
         ' the calls below can be detected.
-        Dim version = SilaCloudRuntime.ActivationContextVersion
+        Dim version = VelratoCloudRuntime.ActivationContextVersion
         Try
             Dim databaseName As String = Convert.ToString(GridView1.GetFocusedRowCellValue("databasename"))
             Dim companyName As String = Convert.ToString(GridView1.GetFocusedRowCellValue("COMPANY"))
@@ -285,10 +285,10 @@ Partial Public Class FrmChoseCombany
             Await SilaCloudRuntime.AuthorizeCompanyOpenAsync(databaseName, _cloudCreateCancellation.Token)
             ' After the await the form may be closing or the context may have changed. Opening the
             ' session then would use stale data.
-            If IsDisposed OrElse _selectorClosing OrElse version <> SilaCloudRuntime.ActivationContextVersion Then
+            If IsDisposed OrElse _selectorClosing OrElse version <> VelratoCloudRuntime.ActivationContextVersion Then
                 Return
             End If
-            Dim connectionString As String = SilaCloudRuntime.ConnectionString(SilaCloudRuntime.Profile.RegistryDatabase)
+            Dim connectionString As String = VelratoCloudRuntime.ConnectionString(VelratoCloudRuntime.Profile.RegistryDatabase)
             Await VelratoStartupCoordinator.StartCompanySession(Me, Nothing, connectionString, databaseName, False,
                                                              Function() MarkSelectorCompleted(), Nothing)
             If ReferenceEquals(OBJ.SQLconn, branchSession) Then
@@ -318,7 +318,7 @@ Partial Public Class FrmChoseCombany
     Private Async Sub CreateCloudCompany()
         If _cloudLoading OrElse _cloudOpening Then Return
         ' An unbound installation is sent to the trial welcome instead of creating a company.
-        If Not SilaCloudRuntime.IsBound Then
+        If Not VelratoCloudRuntime.IsBound Then
             ShowTrialWelcome()
             Return
         End If
@@ -327,10 +327,10 @@ Partial Public Class FrmChoseCombany
         GridControl1.Enabled = False
         BtnNewDB.Enabled = False
         Try
-            If SilaCloudRuntime.PendingAdministration() IsNot Nothing Then
+            If VelratoCloudRuntime.PendingAdministration() IsNot Nothing Then
                 adminRequired = True
             Else
-                Dim companyName As String = SilaCloudRuntime.PendingCompanyName
+                Dim companyName As String = VelratoCloudRuntime.PendingCompanyName
                 ' A pending company name skips both the administration check and the name prompt.
                 If String.IsNullOrWhiteSpace(companyName) Then
                     adminRequired = Await SilaCloudRuntime.CompanyCreationRequiresAdministrationAsync(_cloudCreateCancellation.Token)
@@ -353,7 +353,7 @@ Partial Public Class FrmChoseCombany
                     End If
                 End If
                 If Not adminRequired Then
-                    Dim supplied As String = FrmCloudTrial.AskInitialPassword(Me, SilaCloudRuntime.Profile.CustomerName)
+                    Dim supplied As String = FrmCloudTrial.AskInitialPassword(Me, VelratoCloudRuntime.Profile.CustomerName)
                     ' Nothing means the password dialog was cancelled. A blank password is still
                     ' passed on.
                     If supplied Is Nothing Then Return
@@ -381,7 +381,7 @@ ex, "FrmChoseCombany.CreateCloudCompany", Me, ex.Message, MessageBoxIcon.Exclama
         End Try
         ' This is reached after success, a swallowed cancellation or an error. It acts only while
         ' the form is open and the runtime is online.
-        If Not IsDisposed AndAlso Not _selectorClosing AndAlso SilaCloudRuntime.IsOnline Then
+        If Not IsDisposed AndAlso Not _selectorClosing AndAlso VelratoCloudRuntime.IsOnline Then
             If adminRequired Then
                 OpenCloudAdministration()
             Else
