@@ -109,7 +109,7 @@ Partial Public Class FrmChoseCombany
     Public Sub SetSystemInfo(Optional changeDefaultCompanyDatabase As Boolean = False)
         ' Only the two known product names change anything. For any other name, the settings and
         ' texts keep their current values.
-        If SystemTypeName = SilaName Then
+        If SystemTypeName = VelratoName Then
 
             My.Settings.ApplicationName_ = "TelvaBex"
             ServerConnectionString = "Server=203.0.113.10;Database=dbVelratoActivation;User Id=Velrato;Password=<password>;"
@@ -133,7 +133,7 @@ Partial Public Class FrmChoseCombany
         End If
 
         If changeDefaultCompanyDatabase Then
-            If SystemTypeName = SilaName Then
+            If SystemTypeName = VelratoName Then
 
                 My.Settings.Company_db = "A_TelvaBex"
 

@@ -259,7 +259,7 @@ Partial Public Class FrmEsalHajez
     End Sub
 
     Private Sub BtnReportDesigner_Click(sender As Object, e As EventArgs) Handles BtnReportDesigner.Click
-        Dim Pass1 = SilaName
+        Dim Pass1 = VelratoName
         Dim Pass2 = PelvatixName
         Dim args As New XtraInputBoxArgs
         Dim editor = New TextEdit()

@@ -336,7 +336,7 @@ Partial Public Class FrmFatora
             Dim img As Image = Nothing
 
             ' 1. تحديد الصورة بناءً على نوع النظام
-            If SystemTypeName = SilaName Then
+            If SystemTypeName = VelratoName Then
                 img = My.Resources.Velrato_Logo
             ElseIf SystemTypeName = PelvatixName Then
                 img = My.Resources.Pelvatix_logo_side

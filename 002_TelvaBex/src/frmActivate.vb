@@ -538,7 +538,7 @@ Public Class frmActivate
         Return True
     End Function
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        If SystemTypeName = SilaName Then
+        If SystemTypeName = VelratoName Then
             PictureBox3.Image = My.Resources.Velrato_Logo
             lbllogo.Text = "© " & Now.Year & " VELRATO Technology. All Rights Reserved"
         ElseIf SystemTypeName = PelvatixName Then
@@ -965,11 +965,11 @@ Public Class frmActivate
 
     ''' <summary>
     ''' Activation stays disabled while an activation reset is pending, except for cloud entries and
-    ''' SilaName. The key and name boxes become read-only while busy.
+    ''' VelratoName. The key and name boxes become read-only while busy.
     ''' </summary>
     Private Sub UpdateEntryActions()
         Dim busy = _cloudBusy OrElse _discoveryBusy OrElse _suspendInProgress OrElse _supportOpening OrElse BackgroundWorker1.IsBusy
-        SimpleButton4.Enabled = Not busy AndAlso (CloudEntry OrElse SystemTypeName = SilaName OrElse Not VelratoActivationRuntime.IsActivationResetPending)
+        SimpleButton4.Enabled = Not busy AndAlso (CloudEntry OrElse SystemTypeName = VelratoName OrElse Not VelratoActivationRuntime.IsActivationResetPending)
         BtnDeleteLicense.Enabled = Not busy AndAlso Not CloudEntry
         SimpleButton3.Enabled = Not busy
         BtnSupport.Enabled = Not busy
@@ -992,7 +992,7 @@ Public Class frmActivate
         _supportOpening = True
         UpdateEntryActions()
         Try
-            Select Case SilaActivationSupportPolicy.Resolve(SystemTypeName, SilaName, PelvatixName)
+            Select Case SilaActivationSupportPolicy.Resolve(SystemTypeName, VelratoName, PelvatixName)
                 Case SilaActivationSupportRoute.CentralSupport
                     If CloudEntry Then
                         ZaldaTorRuntime.Open(Me, ZaldaTorEntryPoint.Login, Nothing, Nothing, Nothing)
@@ -1021,7 +1021,7 @@ Public Class frmActivate
     End Sub
 
     Private Sub ConfigureSupportButton()
-        Dim route = SilaActivationSupportPolicy.Resolve(SystemTypeName, SilaName, PelvatixName)
+        Dim route = SilaActivationSupportPolicy.Resolve(SystemTypeName, VelratoName, PelvatixName)
         BtnSupport.Visible = route <> SilaActivationSupportRoute.None
         If route = SilaActivationSupportRoute.RustDesk Then
             BtnSupport.Text = "فتح RustDesk"
@@ -1174,11 +1174,11 @@ Public Class frmActivate
     Private _discoveryBusy As Boolean
 
     ''' <summary>
-    ''' For SilaName outside cloud entry, repair runs the normal activation with repair set,
+    ''' For VelratoName outside cloud entry, repair runs the normal activation with repair set,
     ''' which can refill the saved code. Other products need a chosen company route.
     ''' </summary>
     Private Async Sub RepairThisDevice_Click(sender As Object, e As EventArgs) Handles BtnRepairThisDevice.Click
-        If Not CloudEntry AndAlso SystemTypeName = SilaName Then
+        If Not CloudEntry AndAlso SystemTypeName = VelratoName Then
             Await RunActivationEntryAsync(True)
             Return
         End If
@@ -1256,7 +1256,7 @@ Public Class frmActivate
         ' The same reset-pending rule as UpdateEntryActions, checked again because Enter and
         ' PerformClick bypass the Enabled state.
         If _cloudBusy OrElse _discoveryBusy OrElse _suspendInProgress OrElse _supportOpening OrElse BackgroundWorker1.IsBusy OrElse
-           (Not CloudEntry AndAlso SystemTypeName <> SilaName AndAlso VelratoActivationRuntime.IsActivationResetPending) Then
+           (Not CloudEntry AndAlso SystemTypeName <> VelratoName AndAlso VelratoActivationRuntime.IsActivationResetPending) Then
             Return
         End If
         If Not EntryContextCurrent() Then
@@ -1377,7 +1377,7 @@ Public Class frmActivate
                         _selectedBusiness = groupedNames(list.SelectedIndex).BusinessId
                     End Using
                 End If
-            ElseIf SystemTypeName <> SilaName AndAlso _discovery.Response.Outcome = SilaGroupedOutcome.Ungrouped AndAlso
+            ElseIf SystemTypeName <> VelratoName AndAlso _discovery.Response.Outcome = SilaGroupedOutcome.Ungrouped AndAlso
                work.Route = SilaLicenseRoute.Grouped Then
                 ' A grouped company may only switch to this code when its subscription was deleted.
                 Dim deletedDiscovery = _discovery
@@ -1416,8 +1416,8 @@ Public Class frmActivate
                     Return
                 End If
             ElseIf _discovery.Response.Outcome <> SilaGroupedOutcome.Ungrouped OrElse
-                   (SystemTypeName <> SilaName AndAlso work.Route = SilaLicenseRoute.Grouped) Then
-                If SystemTypeName = SilaName Then
+                   (SystemTypeName <> VelratoName AndAlso work.Route = SilaLicenseRoute.Grouped) Then
+                If SystemTypeName = VelratoName Then
                     ShowReplacementResult(New SilaActivationReplacementResult() With {
                         .Status = _discovery.Response.ResultCode
                     })
@@ -1430,7 +1430,7 @@ Public Class frmActivate
                 Return
             End If
 
-            If SystemTypeName = SilaName Then
+            If SystemTypeName = VelratoName Then
                 ' The code is validated before any confirmation or cleanup is offered.
                 _entryStatus.Text = "جارٍ التحقق من الكود وبيانات التفعيل السابقة…"
                 Dim plan = Await Task.Run(Function() VelratoActivationRuntime.PrepareActivationReplacement(_discovery, _selectedBusiness))
@@ -1487,7 +1487,7 @@ Public Class frmActivate
             BackgroundWorker1.RunWorkerAsync()
         Catch ex As Exception
             Trace.WriteLine("Activation discovery failed. ErrorType=" & ex.GetType().Name)
-            If SystemTypeName = SilaName Then
+            If SystemTypeName = VelratoName Then
                 ShowReplacementResult(New SilaActivationReplacementResult() With {
                     .Status = "REPLACEMENT_ATTEMPT_FAILED",
                     .Failure = ex

@@ -55,7 +55,7 @@ Public Class frmActivationInfo
 
     Private Sub frmActivationInfo_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
-        If TelvaBexModule.SystemTypeName = TelvaBexModule.SilaName Then
+        If TelvaBexModule.SystemTypeName = TelvaBexModule.VelratoName Then
             PictureBox3.Image = My.Resources.Resources.Velrato_Logo
             lbllogo.Text = "© " & Now.Year & " VELRATO Technology. All Rights Reserved"
         ElseIf TelvaBexModule.SystemTypeName = TelvaBexModule.PelvatixName Then
