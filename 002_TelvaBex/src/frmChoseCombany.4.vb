@@ -14,8 +14,8 @@ Partial Public Class FrmChoseCombany
     Private Sub ApplyCompanySelectionProduct(companyDatabase As String)
         Dim databaseName As String = If(companyDatabase, String.Empty)
 
-        If databaseName.IndexOf(SilaName, StringComparison.OrdinalIgnoreCase) >= 0 Then
-            SystemTypeName = SilaName
+        If databaseName.IndexOf(VelratoName, StringComparison.OrdinalIgnoreCase) >= 0 Then
+            SystemTypeName = VelratoName
         ElseIf databaseName.IndexOf(PelvatixName, StringComparison.OrdinalIgnoreCase) >= 0 Then
             SystemTypeName = PelvatixName
         End If
@@ -26,7 +26,7 @@ Partial Public Class FrmChoseCombany
     End Sub
 
     Private Sub UpdateCompanySelectionSupportAvailability()
-        BtnHelp.Visible = ZaldaTorProductPolicy.IsEnabled(SystemTypeName, SilaName)
+        BtnHelp.Visible = ZaldaTorProductPolicy.IsEnabled(SystemTypeName, VelratoName)
         ApplySelectorProductCaption()
     End Sub
 
