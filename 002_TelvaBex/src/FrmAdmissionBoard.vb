@@ -65,7 +65,7 @@ Public Class FrmAdmissionBoard
         view.OptionsCustomization.AllowGroup = False
         view.OptionsSelection.EnableAppearanceFocusedCell = False
         view.RowHeight = 28
-        For Each appearance In {view.Appearance.HeaderPanel, view.Appearance.Row}
+        For Each appearance As DevExpress.Utils.AppearanceObject In {view.Appearance.HeaderPanel, view.Appearance.Row}
             appearance.Options.UseTextOptions = True
             appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
             appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
@@ -82,7 +82,7 @@ Public Class FrmAdmissionBoard
         ' Columns can shrink to 50 px, or to their own width when that is smaller, e.g. 45 stays
         ' 45.
         column.MinWidth = Math.Min(width, 50)
-        For Each appearance In {column.AppearanceHeader, column.AppearanceCell}
+        For Each appearance As DevExpress.Utils.AppearanceObject In {column.AppearanceHeader, column.AppearanceCell}
             appearance.Options.UseTextOptions = True
             appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
             appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
@@ -489,7 +489,7 @@ Public Class FrmAdmissionBoard
             SetUserHistory(0, 0, "طباعة لوحة الإيواء", "طباعة " & docCaption & " عند الساعة: " & Now & " ")
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmAdmissionBoard.PrintClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmAdmissionBoard.PrintClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 

@@ -14,8 +14,8 @@ Partial Public Class FrmChoseCombany
     Private Sub ApplyCompanySelectionProduct(companyDatabase As String)
         Dim databaseName As String = If(companyDatabase, String.Empty)
 
-        If databaseName.IndexOf(SilaName, StringComparison.OrdinalIgnoreCase) >= 0 Then
-            SystemTypeName = SilaName
+        If databaseName.IndexOf(VelratoName, StringComparison.OrdinalIgnoreCase) >= 0 Then
+            SystemTypeName = VelratoName
         ElseIf databaseName.IndexOf(PelvatixName, StringComparison.OrdinalIgnoreCase) >= 0 Then
             SystemTypeName = PelvatixName
         End If
@@ -26,7 +26,7 @@ Partial Public Class FrmChoseCombany
     End Sub
 
     Private Sub UpdateCompanySelectionSupportAvailability()
-        BtnHelp.Visible = ZaldaTorProductPolicy.IsEnabled(SystemTypeName, SilaName)
+        BtnHelp.Visible = ZaldaTorProductPolicy.IsEnabled(SystemTypeName, VelratoName)
         ApplySelectorProductCaption()
     End Sub
 
@@ -90,7 +90,7 @@ Partial Public Class FrmChoseCombany
         End If
         AnyButton_Click(Nothing, Nothing)
         Select Case SilaActivationRuntime.CaptureLicenseWork().Route
-            Case SilaActivationRoute.LocalOpen
+            Case SilaLicenseRoute.Legacy
                 ' A stored activation only shows the info dialog. The activate form is offered
                 ' only when there is none.
                 If SilaActivationRuntime.PeekStoredActivation() Then
@@ -169,7 +169,7 @@ Partial Public Class FrmChoseCombany
                 Dim captureAfterDialog = SilaActivationRuntime.CaptureLicenseWork()
                 ' If the dialog moved the licence onto the local-open route, nothing more is
                 ' needed here.
-                If captureAfterDialog.Route = SilaActivationRoute.LocalOpen Then
+                If captureAfterDialog.Route = SilaLicenseRoute.Legacy Then
                     Return
                 End If
                 ' This is a second initialization after the dialog. A reset shows the info dialog,
@@ -295,9 +295,9 @@ Partial Public Class FrmChoseCombany
                 branchSession = Nothing
             End If
         Catch ex As UnauthorizedAccessException
-            If Not IsDisposed AndAlso Not _selectorClosing Then FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmChoseCombany.OpenCloudCompany", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            If Not IsDisposed AndAlso Not _selectorClosing Then FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmChoseCombany.OpenCloudCompany", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         Catch ex As SilaCloudRequestException
-            If Not IsDisposed AndAlso Not _selectorClosing Then FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmChoseCombany.OpenCloudCompany", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            If Not IsDisposed AndAlso Not _selectorClosing Then FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmChoseCombany.OpenCloudCompany", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         Catch ex As Exception
             If Not IsDisposed AndAlso Not _selectorClosing Then
                 XtraMessageBox.Show(Me,
@@ -369,7 +369,7 @@ Partial Public Class FrmChoseCombany
             adminRequired = True
         Catch ex As Exception
             If Not IsDisposed AndAlso Not _selectorClosing Then
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
 ex, "FrmChoseCombany.CreateCloudCompany", Me, ex.Message, MessageBoxIcon.Exclamation, "")
             End If
         Finally
