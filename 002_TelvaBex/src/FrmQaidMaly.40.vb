@@ -3,7 +3,7 @@ Partial Public Class FrmQaidMaly
 
 #Region "Events"
 
-    Friend Delegate Sub ReminderReadAcknowledgedEventHandler(ByVal item As VelratoReminderItem)
+    Public Delegate Sub ReminderReadAcknowledgedEventHandler(ByVal item As VelratoReminderItem)
 
 #End Region
 

@@ -25,8 +25,8 @@ Partial Public Class FrmSearchItem
     ''' <summary>
     ''' Both timers tick every 500 ms; WithEvents lets handlers attach to their Tick events.
     ''' </summary>
-    Private WithEvents _stockLookupTimer As New Timer() With {.Interval = 500}
-    Private WithEvents _reopenRefreshTimer As New Timer() With {.Interval = 500}
+    Private WithEvents _stockLookupTimer As New System.Windows.Forms.Timer() With {.Interval = 500}
+    Private WithEvents _reopenRefreshTimer As New System.Windows.Forms.Timer() With {.Interval = 500}
     Public Property MedicalRequestMode As Boolean = False
     Public Property HideFinancialValues As Boolean = False
 

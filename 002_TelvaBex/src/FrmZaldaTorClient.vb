@@ -124,9 +124,9 @@ Partial Public Class FrmZaldaTorClient
     Private _activeTicketId As Long
     Private _hasPendingLocalTicket As Boolean
     Private _ticketListLoaded As Boolean
-    Private _clientActorImage As Drawing.Image
-    Private _agentActorImage As Drawing.Image
-    Private _systemActorImage As Drawing.Image
+    Private _clientActorImage As System.Drawing.Image
+    Private _agentActorImage As System.Drawing.Image
+    Private _systemActorImage As System.Drawing.Image
     Private _conversationHtmlImages As ImageCollection
     Private _clientConversationTemplate As HtmlTemplate
     Private _velratoConversationTemplate As HtmlTemplate

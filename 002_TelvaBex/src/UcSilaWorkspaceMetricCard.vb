@@ -2,7 +2,7 @@ Imports System.ComponentModel
 Imports System.Drawing
 Imports System.Globalization
 
-<DefaultProperty(NameOf(MetricKey))>
+<DefaultProperty(NameOf(UcSilaWorkspaceMetricCard.MetricKey))>
 Partial Public Class UcSilaWorkspaceMetricCard
     Inherits DevExpress.XtraEditors.XtraUserControl
 
