@@ -4,7 +4,7 @@ Imports DevExpress.XtraEditors
 Imports Newtonsoft.Json
 Imports ZaldaTor.Core
 
-Partial Public Class FrmVelratoSyncCenter
+Partial Public Class FrmSilaSyncCenter
     Inherits XtraForm
 
     'Importing a transfer file is a write, so it is only offered to a user
