@@ -1,4 +1,4 @@
-// Stands in for DevExpress DevExpress.XtraEditors (borrowed by the grid stand-in until the editors stand-in provides these; delete on merge).
+// Stands in for DevExpress.XtraEditors.Controls.CheckBoxStyle and DevExpress.XtraEditors.DXErrorProvider.ErrorType.
 namespace DevExpress.XtraEditors.Controls
 {
     public enum CheckBoxStyle { Default, Standard, Radio, Custom, SvgCheckBox1, SvgToggle1 }

@@ -1,5 +1,4 @@
-// Stands in for DevExpress.Drawing.DXImage: borrowed here (the editors stand-in owns DevExpress.Drawing
-// but has no DXImage yet); move it there or drop it at merge if that stand-in brings its own.
+// Stands in for DevExpress.Drawing.DXImage: wraps a System.Drawing image.
 using System.Drawing;
 
 namespace DevExpress.Drawing
