@@ -221,7 +221,7 @@ Public Class Sec_Ref
 
         Try
             Using ping As New Net.NetworkInformation.Ping
-                Dim pingReply As Net.NetworkInformation.PingReply = ping.Send("8.8.8.8", 3000)
+                Dim pingReply As Net.NetworkInformation.PingReply = ping.Send(If(Configuration.ConfigurationManager.AppSettings("InternetCheckHost"), "8.8.8.8"), 3000)
                 Return (pingReply.Status = Net.NetworkInformation.IPStatus.Success)
             End Using
         Catch
