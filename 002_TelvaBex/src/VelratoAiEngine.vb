@@ -341,7 +341,7 @@ Public NotInheritable Class VelratoAiEngine
         End Select
     End Function
 
-    Friend Shared Function FailureText(r As VelratoAiClaudeClient.Result) As String
+    Friend Shared Function FailureText(r As SilaAiClaudeClient.Result) As String
         Select Case r.ErrorCode
             Case "not_configured" : Return "سيلا AI غير مهيأ لهذه الشركة بعد: يحتاج الجهاز الرئيسي إلى ربط سحابة سيلا (يتم تلقائيًا خلال دقائق بعد تشغيل سيلا ويب). إن استمر فتواصل مع دعم سيلا."
             Case "auth" : If r.TokenRenewedAfterRefusal Then Return "تعذر الاتصال بخدمة سيلا AI لهذه الشركة الآن، وجُدّد رمز الاتصال تلقائيًا. أعد المحاولة بعد دقيقة، وإن استمر فتواصل مع دعم سيلا." Else Return "تعذر التحقق من اشتراك سيلا AI لهذه الشركة الآن. أعد المحاولة بعد قليل، وإن استمر فتواصل مع دعم سيلا."
@@ -352,7 +352,7 @@ Public NotInheritable Class VelratoAiEngine
         End Select
     End Function
 
-    Private Shared Sub RegisterUsage(r As VelratoAiClaudeClient.Result, quota As VelratoAiQuotaDecision, logContext As SilaAiLogContext, question As String)
+    Private Shared Sub RegisterUsage(r As SilaAiClaudeClient.Result, quota As VelratoAiQuotaDecision, logContext As SilaAiLogContext, question As String)
         ' A call that reports no tokens at all is not recorded.
         If r.InputTokens + r.OutputTokens + r.CacheReadTokens + r.CacheWriteTokens <= 0 Then Return
         Try
@@ -566,7 +566,7 @@ Public NotInheritable Class VelratoAiEngine
 
                 Dim body = BuildBody(choice, system, tools, messages, lastCall)
                 partialWriter.Reset()
-                Dim response = Await VelratoAiClaudeClient.SendAsync(body, Sub(piece) partialWriter.Add(piece), turnBudget.Token, Nothing).ConfigureAwait(False)
+                Dim response = Await SilaAiClaudeClient.SendAsync(body, Sub(piece) partialWriter.Add(piece), turnBudget.Token, Nothing).ConfigureAwait(False)
                 mark("llm" & round.ToString(CultureInfo.InvariantCulture))
 
                 ' The input count includes cache reads and writes, matching what RegisterUsage
@@ -877,7 +877,7 @@ Public NotInheritable Class VelratoAiEngine
             ' Summarizing has its own 30-second limit. Any failure leaves the stored summary
             ' unchanged.
             Using budget As New CancellationTokenSource(TimeSpan.FromSeconds(30))
-                Dim response = Await VelratoAiClaudeClient.SendAsync(body, Nothing, budget.Token, Nothing).ConfigureAwait(False)
+                Dim response = Await SilaAiClaudeClient.SendAsync(body, Nothing, budget.Token, Nothing).ConfigureAwait(False)
                 RegisterUsage(response, quota, logContext, "summary")
                 If response.Succeeded AndAlso response.Text.Trim() <> "" Then
                     SilaAgentConversationStore.SaveSummary(memory.Prompt.ConversationId, response.Text.Trim())

@@ -8,7 +8,7 @@ Imports Newtonsoft.Json.Linq
 
 ''' <summary>
 ''' يعرض للمستخدم استهلاك شركته من alronor AI بالعربية: المستوى والحدود ومتى تتجدد
-''' (VelratoAiClaudeClient.ReadUsage).
+''' (SilaAiClaudeClient.ReadUsage).
 ''' </summary>
 Public NotInheritable Class VelratoAiUsage
 
@@ -25,11 +25,11 @@ Public NotInheritable Class VelratoAiUsage
     End Function
 
     Private Shared Function Run() As SilaAgentToolResult
-        Dim usage As JObject = VelratoAiClaudeClient.ReadUsage()
+        Dim usage As JObject = SilaAiClaudeClient.ReadUsage()
         If usage Is Nothing Then
             ' A missing usage reading together with a direct, non-gateway route means the
             ' company bills its own key, so there is no tier quota to report.
-            If VelratoAiClaudeClient.ResolveRoute() IsNot Nothing AndAlso Not VelratoAiClaudeClient.ResolveRoute().ViaGateway Then
+            If SilaAiClaudeClient.ResolveRoute() IsNot Nothing AndAlso Not SilaAiClaudeClient.ResolveRoute().ViaGateway Then
                 Return SilaAgentToolResult.Text("هذه الشركة تستعمل مفتاح Claude خاصًا بها في إعدادات alronor AI، فلا حصة من alronor عليها؛ استهلاكها في حساب Claude الخاص بها.", 0)
             End If
             ' Also reached when no route resolves at all.

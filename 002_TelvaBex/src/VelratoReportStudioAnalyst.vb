@@ -725,7 +725,7 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
         Dim logContext As New SilaAiLogContext() With {
             .Source = "report-studio-analyst",
             .UserText = turn.Prompt}
-        Dim adminRoute As VelratoAiClaudeClient.Route = Nothing
+        Dim adminRoute As SilaAiClaudeClient.Route = Nothing
         Dim clientID = ""
         Dim liteOnly = False
         Dim notes As String
@@ -789,7 +789,7 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
                                           "كانت لديك نتيجة ناجحة فاكتب شرحها في سطرين بلا أرقام، وإلا فقل بوضوح ما الذي " &
                                           "تعذّر واقترح صيغة أدق."))
                     End If
-                    Dim reply = Await VelratoAiClaudeClient.SendAsync(
+                    Dim reply = Await SilaAiClaudeClient.SendAsync(
                         New Newtonsoft.Json.Linq.JObject From {
                             {"model", model},
                             {"max_tokens", MaxOutputTokens},

@@ -6,7 +6,7 @@ Public NotInheritable Class VelratoReportStudioContext
     ''' Set only by CaptureWeb after construction. Being non-Nothing is what makes a context web
     ''' and routes StillValid to the web check.
     ''' </summary>
-    Private mWebAuthority As VelratoAiArtifactAuthority.Snapshot
+    Private mWebAuthority As SilaAiArtifactAuthority.Snapshot
     ''' <summary>
     ''' Read once from the source when the capture is valid; denied contexts hold -1. StillValid
     ''' compares the live value against it.
@@ -39,7 +39,7 @@ Public NotInheritable Class VelratoReportStudioContext
         mUserRow = userRow
         ' Read from this context's own source, so an archive context pins the archive
         ' database's value, not the live one's.
-        PrivacyGeneration = If(valid, VelratoAiArtifactAuthority.ReadPrivacy(source), -1L)
+        PrivacyGeneration = If(valid, SilaAiArtifactAuthority.ReadPrivacy(source), -1L)
     End Sub
 
     ' Archive generation keeps the live chat's actor, permission identity, session, and branch but replaces company source, permission generation,
@@ -73,7 +73,7 @@ Public NotInheritable Class VelratoReportStudioContext
     Friend Shared Function DenyArchiveFailed() As VelratoReportStudioContext
         Return Deny("تعذر تجهيز سياق أرشيف السنة.")
     End Function
-    Friend ReadOnly Property OriginalWebAuthority As VelratoAiArtifactAuthority.Snapshot
+    Friend ReadOnly Property OriginalWebAuthority As SilaAiArtifactAuthority.Snapshot
         Get
             Return mWebAuthority
         End Get
@@ -297,7 +297,7 @@ Public NotInheritable Class VelratoReportStudioContext
                 current = Convert.ToInt64(context.Rows(0)("UserNo"), Globalization.CultureInfo.InvariantCulture)
                 branch = Convert.ToInt64(context.Rows(0)("BranchID"), Globalization.CultureInfo.InvariantCulture)
             End Using
-            Dim authority As VelratoAiArtifactAuthority.Snapshot = VelratoAiArtifactAuthority.Capture(source, current, sessionId)
+            Dim authority As SilaAiArtifactAuthority.Snapshot = SilaAiArtifactAuthority.Capture(source, current, sessionId)
             Dim user As SilaWebPrints.PrintUser = SilaWebPrints.LoadPrintUser(source, current)
             Dim userRow As DataRow = SilaPermissionDiagnostics.LoadLegacyRow(current, source)
             Dim generation As String = VelratoPermissionEvaluator.GenerationForReader(source, current)
@@ -387,7 +387,7 @@ Public NotInheritable Class VelratoReportStudioContext
     ''' </summary>
     Private Function StillValidCore(readPrivacy As Boolean) As Boolean
         If Not CaptureValid Then Return False
-        If mWebAuthority IsNot Nothing Then Return VelratoAiArtifactAuthority.IsCurrent(mWebAuthority)
+        If mWebAuthority IsNot Nothing Then Return SilaAiArtifactAuthority.IsCurrent(mWebAuthority)
         If mArchiveParent IsNot Nothing Then
             Return mArchiveParent.StillValid() AndAlso ArchiveAuthorityCurrent()
         End If
@@ -403,7 +403,7 @@ Public NotInheritable Class VelratoReportStudioContext
             If CLng(OBJ.ToDec(CurrentBranchID)) <> WorkBranch Then Return False
             If VelratoPermissionEvaluator.GenerationForReader(Source, Actor) <> Generation Then Return False
             If readPrivacy AndAlso
-               VelratoAiArtifactAuthority.ReadPrivacy(Source) <> PrivacyGeneration Then Return False
+               SilaAiArtifactAuthority.ReadPrivacy(Source) <> PrivacyGeneration Then Return False
             If OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing OrElse
                Not SameCompany(OBJ.SQLconn.ConnectionString, Source) Then Return False
             ' The snapshot is reloaded for the pinned generation, and its source binding must

@@ -329,7 +329,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' A capture saved by an earlier attempt is reused, so the amount and PDF stay as first
             ' computed.
             If capture Is Nothing Then
-                Dim authority = VelratoAiArtifactAuthority.Capture(connectionString, user.UserNo, user.Dims.SessionID)
+                Dim authority = SilaAiArtifactAuthority.Capture(connectionString, user.UserNo, user.Dims.SessionID)
                 Dim nativeStatement As SilaWebNativeStatement = Nothing,
                     amount As Decimal,
                     currency = ""
@@ -363,7 +363,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 connectionString, requestId, user.UserNo, kind, channel, account.TreeID, capture.Recipient, capture.Message)
         End If
         ' The authority is checked on every path, including resumed ones, before anything is sent.
-        If Not VelratoAiArtifactAuthority.IsCurrent(capture.Authority) Then
+        If Not SilaAiArtifactAuthority.IsCurrent(capture.Authority) Then
             Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
         End If
         If channel = "sms" Then
