@@ -25,7 +25,7 @@ Public Class RptLabResultReport
         FacilitySubtitle.Text = If(subtitle, "")
         AddressLabel.Text = If(address, "")
         ' A logo path that is missing on this machine prints no logo rather than failing the report.
-        Logo.ImageUrl = If(Not String.IsNullOrWhiteSpace(logo) AndAlso IO.File.Exists(logo), logo, Nothing)
+        Me.Logo.ImageUrl = If(Not String.IsNullOrWhiteSpace(logo) AndAlso IO.File.Exists(logo), logo, Nothing)
         PatientCell.Text = "المريض: " & first.SickName & " (" & first.SickNo.ToString(CultureInfo.InvariantCulture) & ")" &
             AgeText(first.BirthDate, first.TestDate) & If(String.IsNullOrWhiteSpace(first.Sex), "", " — " & first.Sex)
         RequestCell.Text = "الطلب: " & first.FatoraID.ToString(CultureInfo.InvariantCulture) &

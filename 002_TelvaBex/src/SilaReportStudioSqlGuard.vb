@@ -54,6 +54,13 @@ Friend NotInheritable Class SilaReportStudioSqlGuard
         Public Property Additive As Boolean
     End Class
 
+    ''' <summary>A result column that is the plain SUM of one pack measure.</summary>
+    Friend NotInheritable Class PlainSum
+        Public Property ResultColumn As String
+        Public Property PackName As String
+        Public Property Measure As String
+    End Class
+
     Friend NotInheritable Class Verdict
         Public Property Ok As Boolean
         Public Property Message As String = ""
@@ -63,6 +70,10 @@ Friend NotInheritable Class SilaReportStudioSqlGuard
         Public Property Columns As New List(Of ResultColumn)
         ''' <summary>False when the query joins more than one fact pack, so totals may count rows twice.</summary>
         Public Property AutoTotals As Boolean
+        ''' <summary>The query reads one pack whole (no filter, limit, distinct, set operation,
+        ''' subquery or join), so its rows split that pack's rows and their sums add up to the pack's totals.</summary>
+        Public Property SinglePackPartition As Boolean
+        Public Property PlainSums As New List(Of PlainSum)
     End Class
 
     Private Enum TokenType
@@ -97,6 +108,8 @@ Friend NotInheritable Class SilaReportStudioSqlGuard
          "POWER SQRT DATEADD DATEDIFF DATEPART DATENAME YEAR MONTH DAY EOMONTH DATEFROMPARTS GETDATE LEN LEFT RIGHT SUBSTRING " &
          "UPPER LOWER LTRIM RTRIM TRIM REPLACE CONCAT CHARINDEX FORMAT IIF ROW_NUMBER RANK DENSE_RANK NTILE LAG LEAD STRING_AGG " &
          "STDEV VAR DECIMAL NUMERIC NVARCHAR VARCHAR NCHAR CHAR DATETIME2 TIME").Split(" "c), StringComparer.OrdinalIgnoreCase)
+    Private Shared ReadOnly PartitionBreakers As New HashSet(Of String)(
+        "WHERE HAVING TOP DISTINCT OFFSET JOIN APPLY UNION EXCEPT INTERSECT".Split(" "c), StringComparer.OrdinalIgnoreCase)
     Private Shared ReadOnly SourceStarts As New HashSet(Of String)({"FROM", "JOIN", "APPLY"}, StringComparer.OrdinalIgnoreCase)
     Private Shared ReadOnly SourceEnds As New HashSet(Of String)({"WHERE", "GROUP", "HAVING", "ORDER", "UNION", "EXCEPT", "INTERSECT", "ON", "OPTION"}, StringComparer.OrdinalIgnoreCase)
 
@@ -200,6 +213,9 @@ Friend NotInheritable Class SilaReportStudioSqlGuard
         verdict.Sql = text
         verdict.Packs.AddRange(used.Select(Function(p) p.Name).Distinct(StringComparer.OrdinalIgnoreCase))
         verdict.AutoTotals = used.Where(Function(p) Not p.IsDimension).Select(Function(p) p.Name).Distinct(StringComparer.OrdinalIgnoreCase).Count() <= 1
+        verdict.SinglePackPartition = used.Count = 1 AndAlso sources.Values.All(Function(p) p Is used(0)) AndAlso
+            tokens.Where(Function(t) IsWord(t, "SELECT")).Count() = 1 AndAlso
+            Not tokens.Any(Function(t) t.Type = TokenType.Word AndAlso PartitionBreakers.Contains(t.Value))
         Dim columnProblem = ReadResultColumns(tokens, sources, used, verdict)
         If columnProblem IsNot Nothing Then Return Refuse(verdict, columnProblem)
         verdict.Ok = True
@@ -261,11 +277,15 @@ Friend NotInheritable Class SilaReportStudioSqlGuard
         Do While i <= tokens.Count
             Dim finished = i = tokens.Count OrElse (tokens(i).Depth = 0 AndAlso (IsWord(tokens(i), "FROM") OrElse IsSymbol(tokens(i), ",")))
             If finished Then
-                Dim column = Describe(item, sources, used)
+                Dim summed As PackColumn = Nothing
+                Dim column = Describe(item, sources, used, summed)
                 If column Is Nothing Then Return "كل عمود ناتج يحتاج اسمًا مختلفًا (AS)."
                 If verdict.Columns.Any(Function(c) String.Equals(c.Name, column.Name, StringComparison.OrdinalIgnoreCase)) Then Return "كل عمود ناتج يحتاج اسمًا مختلفًا (AS)."
                 If Not verdict.AutoTotals Then column.Additive = False
                 verdict.Columns.Add(column)
+                If verdict.SinglePackPartition AndAlso summed IsNot Nothing Then
+                    verdict.PlainSums.Add(New PlainSum With {.ResultColumn = column.Name, .PackName = used(0).Name, .Measure = summed.Name})
+                End If
                 item.Clear()
                 If i = tokens.Count OrElse IsWord(tokens(i), "FROM") Then Exit Do
             Else
@@ -276,7 +296,8 @@ Friend NotInheritable Class SilaReportStudioSqlGuard
         Return Nothing
     End Function
 
-    Private Shared Function Describe(item As List(Of Token), sources As Dictionary(Of String, Pack), used As List(Of Pack)) As ResultColumn
+    ''' <summary>summed: the pack measure when the column is SUM of it.</summary>
+    Private Shared Function Describe(item As List(Of Token), sources As Dictionary(Of String, Pack), used As List(Of Pack), ByRef summed As PackColumn) As ResultColumn
         If item.Count = 0 Then Return Nothing
         Dim name As String = Nothing
         Dim expression = item
@@ -304,6 +325,7 @@ Friend NotInheritable Class SilaReportStudioSqlGuard
         If inner Is Nothing Then Return result
         result.Role = inner.Role
         If inner.Kind <> MeasureKind.None Then
+            If head = "SUM" Then summed = inner
             result.Kind = ColumnKind.Number
             result.Additive = (head = "SUM" OrElse head = "") AndAlso
                 (inner.Kind = MeasureKind.BaseAmount OrElse inner.Kind = MeasureKind.BaseQuantity OrElse inner.Kind = MeasureKind.Count)
