@@ -7,9 +7,9 @@ Imports System.Text
 ''' (schema-qualified names included), SELECT * and any function outside a fixed list are refused.
 ''' The verdict names the packs to build and describes the result columns.
 ''' </summary>
-Friend NotInheritable Class SilaReportStudioSqlGuard
+Public NotInheritable Class SilaReportStudioSqlGuard
 
-    Friend Enum MeasureKind
+    Public Enum MeasureKind
         None
         BaseAmount
         DocumentAmount
@@ -19,7 +19,7 @@ Friend NotInheritable Class SilaReportStudioSqlGuard
         Count
     End Enum
 
-    Friend Enum ColumnRole
+    Public Enum ColumnRole
         None
         DateValue
         Currency
@@ -27,25 +27,25 @@ Friend NotInheritable Class SilaReportStudioSqlGuard
     End Enum
 
     ''' <summary>Whether a result column is known to be a number.</summary>
-    Friend Enum ColumnKind
+    Public Enum ColumnKind
         Unknown
         Number
     End Enum
 
-    Friend NotInheritable Class PackColumn
+    Public NotInheritable Class PackColumn
         Public Property Name As String
         Public Property Kind As MeasureKind
         Public Property Role As ColumnRole
     End Class
 
-    Friend NotInheritable Class Pack
+    Public NotInheritable Class Pack
         Public Property Name As String
         Public Property IsDimension As Boolean
         Public Property KeyColumn As String
         Public Property Columns As New List(Of PackColumn)
     End Class
 
-    Friend NotInheritable Class ResultColumn
+    Public NotInheritable Class ResultColumn
         Public Property Name As String
         Public Property Kind As ColumnKind
         Public Property Role As ColumnRole
@@ -55,13 +55,13 @@ Friend NotInheritable Class SilaReportStudioSqlGuard
     End Class
 
     ''' <summary>A result column that is the plain SUM of one pack measure.</summary>
-    Friend NotInheritable Class PlainSum
+    Public NotInheritable Class PlainSum
         Public Property ResultColumn As String
         Public Property PackName As String
         Public Property Measure As String
     End Class
 
-    Friend NotInheritable Class Verdict
+    Public NotInheritable Class Verdict
         Public Property Ok As Boolean
         Public Property Message As String = ""
         ''' <summary>The query as it is to run, without a trailing semicolon.</summary>
@@ -116,7 +116,7 @@ Friend NotInheritable Class SilaReportStudioSqlGuard
     Private Sub New()
     End Sub
 
-    Friend Shared Function Check(sql As String, packs As IEnumerable(Of Pack)) As Verdict
+    Public Shared Function Check(sql As String, packs As IEnumerable(Of Pack)) As Verdict
         Dim verdict As New Verdict()
         Dim text = If(sql, "").Trim()
         Do While text.EndsWith(";", StringComparison.Ordinal)
