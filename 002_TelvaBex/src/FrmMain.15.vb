@@ -226,7 +226,7 @@ Partial Public Class FrmMain
         End If
 
         OpenOrActivateWorkspaceModule(profile.ModuleKey, moduleTitle,
-                                               Function() New FrmWorkspaceReceipt(profile, catalogModule, Nothing, moduleTitle) With {.WindowState = FormWindowState.Maximized})
+                                               Function() New FrmWorkspaceReceipts(profile, catalogModule, Nothing, moduleTitle) With {.WindowState = FormWindowState.Maximized})
     End Sub
 
     Private Sub OpenWorkspaceForeignCurrencyDashboard()
