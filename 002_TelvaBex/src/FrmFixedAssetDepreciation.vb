@@ -1,3 +1,5 @@
+Imports DevExpress.XtraEditors
+
 ''' <summary>
 ''' Monthly depreciation of fixed assets: previews a month's lines, posts them as a run with its
 ''' journal entry, and lists the posted runs. OpenDepRun shows one run's lines; OpenAssetHistory
