@@ -1,6 +1,9 @@
 Imports System.Windows.Forms
 Imports TelvaBex
 
+' The forms of these tests share one message loop under Xvfb, so the tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class ChooseBranchTests
     <Fact>
     Public Sub EnterChoosesTheBranchTheFormFocusedFirst()
