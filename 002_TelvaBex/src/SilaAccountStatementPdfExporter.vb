@@ -89,15 +89,15 @@ Public NotInheritable Class SilaAccountStatementPdfExporter
         ' The hooks receive the final balance as a Decimal under "TreeMelsavel", while the report
         ' parameter of the same name holds the N3 text set earlier. Both come from totals over
         ' the same rows, so they agree.
-        Dim outputContext As New SilaNumberDisplayHooks.OutputContext(
+        Dim outputContext As New VelratoNumberDisplayHooks.OutputContext(
             numberFormats,
             New Dictionary(Of String, Decimal)(StringComparer.Ordinal) From {{"TreeMelsavel", totals.FinalBalance}},
             Nothing)
-        SilaNumberDisplayHooks.BindOutput(report, outputContext)
+        VelratoNumberDisplayHooks.BindOutput(report, outputContext)
 
         ' Binding and preparation come before CreateDocument, which generates the pages that
         ' are then exported.
-        SilaNumberDisplayHooks.PrepareBound(report)
+        VelratoNumberDisplayHooks.PrepareBound(report)
         report.CreateDocument()
         report.ExportToPdf(filePath)
 

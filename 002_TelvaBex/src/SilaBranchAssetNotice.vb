@@ -59,9 +59,9 @@ Public NotInheritable Class SilaBranchAssetNotice
         Dim state = ReadState(OBJ.SQLconn.ConnectionString)
         If state.Item1 = 0 AndAlso state.Item2 = 0 Then Return True
         ' When both counts are non-zero, only the pending-movements line is shown.
-        Return SilaOfflineDialogs.AskOne(owner, Title,
+        Return VelratoOfflineDialogs.AskOne(owner, Title,
             If(state.Item2 > 0, PendingLine, DetachedLine),
-            "متابعة", "رجوع", False, SilaOfflineDialogs.DialogIcon.Warning)
+            "متابعة", "رجوع", False, VelratoOfflineDialogs.DialogIcon.Warning)
     End Function
 
 End Class

@@ -126,9 +126,9 @@ Public NotInheritable Class SilaBranchFallback
     End Function
 
     Public Shared Function AskContinueOnLocal(ByVal owner As IWin32Window) As Boolean
-        Return SilaOfflineDialogs.AskOne(owner, AskTitle,
+        Return VelratoOfflineDialogs.AskOne(owner, AskTitle,
             AskTextFor(DirtyScreenNames(TryCast(owner, Form))),
-            AskContinue, AskWait, True, SilaOfflineDialogs.DialogIcon.Question)
+            AskContinue, AskWait, True, VelratoOfflineDialogs.DialogIcon.Question)
     End Function
 
     ''' <summary>
@@ -161,8 +161,8 @@ Public NotInheritable Class SilaBranchFallback
     End Function
 
     Public Shared Function AskReturnOnline(ByVal owner As IWin32Window) As Boolean
-        Return SilaOfflineDialogs.AskOne(owner, ReturnTitle, ReturnAsk,
-            ReturnYes, ReturnLater, True, SilaOfflineDialogs.DialogIcon.Question)
+        Return VelratoOfflineDialogs.AskOne(owner, ReturnTitle, ReturnAsk,
+            ReturnYes, ReturnLater, True, VelratoOfflineDialogs.DialogIcon.Question)
     End Function
 
     ''' <summary>

@@ -59,7 +59,7 @@ Partial Friend NotInheritable Class SilaCashierAgentHost
             Using report
                 report.PrintingSystem.ShowPrintStatusDialog = False
                 report.PrintingSystem.ShowMarginsWarning = False
-                SilaNumberDisplayHooks.PrepareBound(report)
+                VelratoNumberDisplayHooks.PrepareBound(report)
                 report.CreateDocument()
                 If exportTarget.Length > 0 Then
                     report.ExportToPdf(exportTarget)

@@ -137,7 +137,7 @@ Public NotInheritable Class SilaCrmDesktop
                 Dim f As New FrmCrmToday(service) : f.Show(owner)
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "SilaCrmDesktop.Open", owner, ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "SilaCrmDesktop.Open", owner, ex.Message, MessageBoxIcon.Error, "")
         End Try
     End Sub
 
@@ -162,7 +162,7 @@ Public NotInheritable Class SilaCrmDesktop
             Dim service = CreateService() : service.EnsureReadyForUse() : service.GetAccess()
             Dim f As Form = New FrmCrmDeals(service) : VelratoFormPlacement.CenterOnOwner(f, owner, False) : f.Show(owner)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "SilaCrmDesktop.OpenDeals", owner, ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "SilaCrmDesktop.OpenDeals", owner, ex.Message, MessageBoxIcon.Error, "")
         End Try
     End Sub
     Public Shared Sub OpenCases(ByVal owner As Form)
@@ -171,7 +171,7 @@ Public NotInheritable Class SilaCrmDesktop
             Dim service = CreateService() : service.EnsureReadyForUse() : service.GetAccess()
             Dim f As Form = New FrmCrmCases(service) : VelratoFormPlacement.CenterOnOwner(f, owner, False) : f.Show(owner)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "SilaCrmDesktop.OpenCases", owner, ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "SilaCrmDesktop.OpenCases", owner, ex.Message, MessageBoxIcon.Error, "")
         End Try
     End Sub
     Public Shared Sub OpenSettings(ByVal owner As Form, ByVal s As SilaCrmService)
@@ -180,7 +180,7 @@ Public NotInheritable Class SilaCrmDesktop
             If Not s.GetAccess().IsManager Then Throw New UnauthorizedAccessException("إعدادات علاقات العملاء لمدير الفريق")
             Using f As New FrmCrmSettings(s) : f.ShowDialog(owner) : End Using
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "SilaCrmDesktop.OpenSettings", owner, ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "SilaCrmDesktop.OpenSettings", owner, ex.Message, MessageBoxIcon.Error, "")
         End Try
     End Sub
     ''' <summary>
@@ -281,7 +281,7 @@ Public NotInheritable Class SilaCrmDesktop
                                          Try
                                              s.LinkDocument("Deal", dealId, sheetId, savedId, "عرض سعر " & CStr(savedId))
                                          Catch ex As Exception
-                                             FrmSilaErrorDetails.ShowFailureWithSeverity("حُفظ رأس المستند. تعذر ربطه بالفرصة.", ex, "SilaCrmDesktop.NewQuotation", owner, "حُفظ رأس المستند. تعذر ربطه بالفرصة: " & ex.Message, MessageBoxIcon.Error, "")
+                                             FrmVelratoErrorDetails.ShowFailureWithSeverity("حُفظ رأس المستند. تعذر ربطه بالفرصة.", ex, "SilaCrmDesktop.NewQuotation", owner, "حُفظ رأس المستند. تعذر ربطه بالفرصة: " & ex.Message, MessageBoxIcon.Error, "")
                                          End Try
                                      End Sub
         AddHandler f.Shown, Sub() f.TreeID.Text = CStr(pr("TreeID"))
@@ -292,7 +292,7 @@ Public NotInheritable Class SilaCrmDesktop
                                          ' nothing.
                                          If Long.TryParse(f.FatoraID.Text, savedId) AndAlso savedId > 0 Then s.LinkDocument("Deal", dealId, CInt(f.DocumentType_Sheet), savedId, "عرض سعر " & CStr(savedId))
                                      Catch ex As Exception
-                                         FrmSilaErrorDetails.ShowFailureWithSeverity("حفظ المستند مستقل. تعذر ربطه بالفرصة. استخدم ربط مستند من بطاقة الفرصة.", ex, "SilaCrmDesktop.NewQuotation", owner, "حفظ المستند مستقل. تعذر ربطه بالفرصة: " & ex.Message & Environment.NewLine & "استخدم ربط مستند من بطاقة الفرصة.", MessageBoxIcon.Error, "")
+                                         FrmVelratoErrorDetails.ShowFailureWithSeverity("حفظ المستند مستقل. تعذر ربطه بالفرصة. استخدم ربط مستند من بطاقة الفرصة.", ex, "SilaCrmDesktop.NewQuotation", owner, "حفظ المستند مستقل. تعذر ربطه بالفرصة: " & ex.Message & Environment.NewLine & "استخدم ربط مستند من بطاقة الفرصة.", MessageBoxIcon.Error, "")
                                      End Try
                                  End Sub
         f.Show(owner)

@@ -57,7 +57,7 @@ Public NotInheritable Class SilaFinancialStatementsPrintService
          viewer.DocumentTitel = report.DisplayName
          viewer.ShowDialog(owner)
       Catch ex As Exception
-         FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إنشاء تقرير القوائم المالية.", ex, "SilaFinancialStatementsPrintService.ShowPackage", Nothing, "تعذر إنشاء تقرير القوائم المالية:" & Environment.NewLine & ex.Message, MessageBoxIcon.Error, "")
+         FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إنشاء تقرير القوائم المالية.", ex, "SilaFinancialStatementsPrintService.ShowPackage", Nothing, "تعذر إنشاء تقرير القوائم المالية:" & Environment.NewLine & ex.Message, MessageBoxIcon.Error, "")
       End Try
    End Sub
 

@@ -406,7 +406,7 @@ Friend NotInheritable Class SilaGridPrint
         VelratoReportFrame.ApplyNeutralLook(link)
         AddHandler link.BeforeCreateAreas, Sub(sender As Object, e As EventArgs)
                                                Dim grid = TryCast(link.Component, GridControl)
-                                               If grid IsNot Nothing Then SilaDocumentStateMark.ApplyToPrintingSystem(link.PrintingSystem, grid.FindForm())
+                                               If grid IsNot Nothing Then VelratoDocumentStateMark.ApplyToPrintingSystem(link.PrintingSystem, grid.FindForm())
                                                ' The reversal lasts only while areas are built.
                                                ' AfterCreateAreas puts the grid back.
                                                ReverseColumns(link, state)

@@ -151,7 +151,7 @@ Public NotInheritable Class SilaGuideRuntime
             ' With no topic, the guide opens in its not-found state rather than failing.
             OpenContext(context, topic, topic Is Nothing)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذّر فتح دليل المستخدم.",
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذّر فتح دليل المستخدم.",
                 ex, "SilaGuideRuntime.OpenFor", Nothing,
                 "تعذّر فتح دليل المستخدم: " & ex.Message,
                 MessageBoxIcon.Asterisk, "")

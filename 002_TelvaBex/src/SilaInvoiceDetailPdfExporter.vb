@@ -142,9 +142,9 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
         report.DataMember = lineTable.TableName
         ' The number hooks are bound before PrepareBound and the export. No source amounts are
         ' passed for the built-in layout.
-        SilaNumberDisplayHooks.BindOutput(report, New SilaNumberDisplayHooks.OutputContext(numberFormats, Nothing, Nothing))
+        VelratoNumberDisplayHooks.BindOutput(report, New VelratoNumberDisplayHooks.OutputContext(numberFormats, Nothing, Nothing))
 
-        SilaNumberDisplayHooks.PrepareBound(report)
+        VelratoNumberDisplayHooks.PrepareBound(report)
         report.ExportToPdf(fullPath)
 
         Return New SilaPdfExportResult() With {
@@ -311,7 +311,7 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
         If paperType = 1 Then report.PaperKind = DXPaperKind.A5
         ' PrepareBound runs after all parameters, images and paper settings are applied, just
         ' before the document is built.
-        SilaNumberDisplayHooks.PrepareBound(report)
+        VelratoNumberDisplayHooks.PrepareBound(report)
         ' The document must be created before PrintingSystem.Document exists. A failure to set
         ' the page-width fit is ignored and the export still goes ahead.
         report.CreateDocument()
@@ -361,7 +361,7 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
         Dim sourceAmounts = New Dictionary(Of String, Decimal)(StringComparer.Ordinal) From {
             {"FatoraPCs", ComputeInvoiceRawQuantity(detailRows)}
         }
-        SilaNumberDisplayHooks.BindOutput(report, New SilaNumberDisplayHooks.OutputContext(numberFormats, sourceAmounts, Nothing))
+        VelratoNumberDisplayHooks.BindOutput(report, New VelratoNumberDisplayHooks.OutputContext(numberFormats, sourceAmounts, Nothing))
         SetReportParameter(report, "CharTotal", charTotal, appliedParameters)
         SetReportParameter(report, "TreeInfo", treeInfo, appliedParameters)
         SetReportParameter(report, "StoreInfo", ReadText(invoiceRow, "StoreName"), appliedParameters)
@@ -865,7 +865,7 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
     End Function
 
     Private Shared Function NumberAmountWords(formats As VelratoNumberFormat.Snapshot, amount As Decimal, currency As String) As String
-        Return SilaNumberDisplayHooks.AmountWords(formats, amount, currency, "جزء", Function(value, name, part) BuildArabicAmountWords(value, name))
+        Return VelratoNumberDisplayHooks.AmountWords(formats, amount, currency, "جزء", Function(value, name, part) BuildArabicAmountWords(value, name))
     End Function
 
     Private Shared Function ComputeInvoiceRawQuantity(detailRows As DataTable) As Decimal

@@ -441,7 +441,7 @@ Public Class SilaInvoiceExpenseGridUi
             Try
                 click(sender, EventArgs.Empty)
             Catch ex As Exception
-                FrmSilaErrorDetails.ShowFailureWithSeverity(
+                FrmVelratoErrorDetails.ShowFailureWithSeverity(
                     "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex,
                     "FrmInvoiceExpenseEditor.SelectAccountOrCurrency", FindForm(), ex.Message, MessageBoxIcon.Error, "")
             End Try
@@ -465,7 +465,7 @@ Public Class SilaInvoiceExpenseGridUi
         Try
             PickAccount(sender, e)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmInvoiceExpenseEditor.SelectExpenseAccount", FindForm(), ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmInvoiceExpenseEditor.SelectExpenseAccount", FindForm(), ex.Message, MessageBoxIcon.Error, "")
         End Try
         ' A line left without an account, because the pick was cancelled or failed, is removed
         ' again. ExpensesChanged is still raised.
@@ -588,7 +588,7 @@ Public Class SilaInvoiceExpenseGridUi
             End If
             _view.ShowEditor()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmInvoiceExpenseEditor.SaveExpenses", FindForm(), ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmInvoiceExpenseEditor.SaveExpenses", FindForm(), ex.Message, MessageBoxIcon.Exclamation, "")
         Finally
             _handlingKey = False
         End Try

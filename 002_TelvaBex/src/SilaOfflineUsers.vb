@@ -305,7 +305,7 @@ Public NotInheritable Class SilaOfflineUsers
             Dim current As New Dictionary(Of Long, CompanyUser)
             ' Rebuilt from this read only. A user no longer excluded leaves the set.
             state.Excluded.Clear()
-            For Each user In readUsers
+            For Each user As CompanyUser In readUsers
                 If user.Excluded Then
                     state.Excluded.Add(user.UserNo)
                     user.Password = Nothing
@@ -357,7 +357,7 @@ Public NotInheritable Class SilaOfflineUsers
             Dim built = 0
 
             ' كل مستخدم يُفحص مرة واحدة في كل دور.
-            For Each user In ordered
+            For Each user As CompanyUser In ordered
                 token.ThrowIfCancellationRequested()
                 Dim st = StateOf(state, user.UserNo)
 
@@ -399,14 +399,14 @@ Public NotInheritable Class SilaOfflineUsers
             Next
 
             ' لا كلمة مرور بعد هذه المرحلة.
-            For Each user In readUsers
+            For Each user As CompanyUser In readUsers
                 user.Password = Nothing
             Next
             WriteState(store, state)
 
             ' اللقطات: فقط لمن له تحقق محفوظ.
             If Not stopped Then
-                For Each user In ordered
+                For Each user As CompanyUser In ordered
                     If SilaOfflineLogin.HasUser(store, user.UserNo) Then
                         Dim st = StateOf(state, user.UserNo)
                         ' Skipped snapshots are counted before the budget check, so they never use
@@ -508,7 +508,7 @@ Public NotInheritable Class SilaOfflineUsers
             ' readUsers is Nothing when the read failed, and otherwise every password is wiped
             ' whatever happened above.
             If readUsers IsNot Nothing Then
-                For Each user In readUsers
+                For Each user As CompanyUser In readUsers
                     user.Password = Nothing
                 Next
             End If
