@@ -36,7 +36,7 @@ Partial Public Module SilaActivationRuntime
                                            ' A reply is applied only when all four conditions
                                            ' hold. Any missing check would save a state the server
                                            ' did not authorise.
-                                           If replacementState Is Nothing OrElse Not replacementState.IsSuccessful OrElse Not replacementState.IsTrustworthyActiveSnapshot OrElse replacementState.AuthorityDecision.Kind <> SilaClientLicenseAuthorityKind.Apply Then
+                                           If replacementState Is Nothing OrElse Not replacementState.IsSuccessful OrElse Not replacementState.IsTrustworthyActiveSnapshot OrElse replacementState.AuthorityDecision.Kind <> SilaLicenseAuthorityKind.Active Then
                                                result.Status = If(replacementState Is Nothing, "INVALID_RESPONSE", replacementState.ResultCode)
                                                Return intent
                                            End If
@@ -236,7 +236,7 @@ Partial Public Module SilaActivationRuntime
                     Dim refreshedState As VelratoClientLicenseState = Nothing
                     Dim currentFingerprint As String = GetCurrentDeviceFingerprint()
                     Dim refreshed As Boolean = activationService.TryRefresh(System.Convert.ToString(My.Settings.ApplicationName_).Trim(), savedActivationData.System_ACTIVATION, currentFingerprint, TelvaBexModule.TelvaBexVersion, refreshedState)
-                    If refreshed AndAlso refreshedState IsNot Nothing AndAlso refreshedState.IsSuccessful AndAlso refreshedState.IsTrustworthyActiveSnapshot AndAlso refreshedState.AuthorityDecision.Kind = SilaClientLicenseAuthorityKind.Apply Then
+                    If refreshed AndAlso refreshedState IsNot Nothing AndAlso refreshedState.IsSuccessful AndAlso refreshedState.IsTrustworthyActiveSnapshot AndAlso refreshedState.AuthorityDecision.Kind = SilaLicenseAuthorityKind.Active Then
                         SaveModernLicenseStateLegacy(refreshedState, savedActivationData.System_ACTIVATION, savedActivationData.System_onwer, currentFingerprint, True)
                         ' Identity registration happens after the state is saved, and its outcome
                         ' does not change the Success result.

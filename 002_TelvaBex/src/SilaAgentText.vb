@@ -36,6 +36,10 @@ Public NotInheritable Class SilaAgentText
         Return obj
     End Function
 
+    Public Shared Function ObjectSchema() As JObject
+        Return ObjectSchema(Nothing)
+    End Function
+
     Public Shared Function Prop(name As String, type As String, description As String,
                                 Optional enumValues As String() = Nothing) As JProperty
         Dim inner As New JObject(New JProperty("type", type),

@@ -13,7 +13,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
         Optional initialPassword As String = Nothing,
         Optional setup As VelratoCloudCompanySetup = Nothing
     ) As Task
-        RequireSilaOnline()
+        RequireVelratoOnline()
         Initialize()
         ' Any mode change during an await bumps _modeGeneration. The checks after each await then
         ' abandon this run instead of writing into a different mode.

@@ -88,7 +88,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
     Public Shared Async Function DownloadPortableBackupAsync(
         info As VelratoPortableBackupInfo, destination As String,
         progress As IProgress(Of Integer), cancellation As CancellationToken) As Task
-        RequireSilaOnline()
+        RequireVelratoOnline()
         If info.State <> "Ready" OrElse Not info.Size.HasValue OrElse String.IsNullOrEmpty(info.Sha256) Then Throw New IO.InvalidDataException("النسخة غير جاهزة للتنزيل.")
         Await DownloadBackupFileAsync(
             SilaCloudPolicy.ServiceUri(ServiceUrl), _binding.DeviceToken, $"v1/backups/{info.RequestId}/download",

@@ -16,8 +16,8 @@ Partial Public NotInheritable Class SilaCloudRuntime
         progress As IProgress(Of Integer),
         cancellation As CancellationToken,
         modeToken As CancellationToken,
-        handler As HttpMessageHandler,
-        discardOnMismatch As Boolean) As Task
+        Optional handler As HttpMessageHandler = Nothing,
+        Optional discardOnMismatch As Boolean = False) As Task
         If info.State <> "Ready" OrElse info.Size Is Nothing OrElse String.IsNullOrEmpty(info.Sha256) Then
             Throw New InvalidDataException("النسخة غير جاهزة للتنزيل.")
         End If
@@ -220,7 +220,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
            cancellation As CancellationToken,
            Optional enrollmentUrl As String = Nothing,
            Optional accountToken As String = Nothing) As Task(Of T)
-        RequireSilaOnline()
+        RequireVelratoOnline()
         Dim address As Uri = SilaCloudPolicy.ServiceUri(If(enrollmentUrl, ServiceUrl))
         Dim client As HttpClient = SharedClientFor(address)
         Dim json As String = If(body Is Nothing, Nothing, JsonConvert.SerializeObject(body))

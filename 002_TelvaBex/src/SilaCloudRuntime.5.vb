@@ -4,7 +4,7 @@ Imports System.Threading
 Imports Newtonsoft.Json
 Partial Public NotInheritable Class SilaCloudRuntime
     Public Shared Async Function EnrollAsync(url As String, code As String, cancellation As CancellationToken) As Task
-        RequireSilaOnline()
+        RequireVelratoOnline()
         Initialize()
         Dim generation = _modeGeneration
         If IsBound Then Throw New InvalidOperationException("الجهاز مرتبط بالفعل. إلغاء الربط أو تغييره يتم بواسطة المهندس.")
@@ -47,7 +47,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
         End Try
     End Function
     Private Shared Async Function RefreshCoreAsync(cancellation As CancellationToken) As Task
-        RequireSilaOnline() : Initialize()
+        RequireVelratoOnline() : Initialize()
         Dim generation = _modeGeneration
         ' Each refresh takes a new version number; only the newest refresh may apply its profile,
         ' and an older one that finishes later returns without changing state.

@@ -8,7 +8,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
     ''' </summary>
     Public Shared Async Function ReleaseTrialClaimAsync(code As String, cancellation As System.Threading.CancellationToken) As Task(Of Boolean)
 
-        RequireSilaOnline()
+        RequireVelratoOnline()
         Dim fp As String = SilaActivationRuntime.GetCurrentDeviceFingerprint()
         ' Fails before any request is made, so a release is never sent without a device
         ' fingerprint.

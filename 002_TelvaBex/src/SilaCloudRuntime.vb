@@ -251,7 +251,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
         Return phone
     End Function
     Public Shared Function CreateTrialPhoneContext() As VelratoCloudTrialPhoneContext
-        RequireSilaOnline()
+        RequireVelratoOnline()
         Initialize()
         If Not IsOnline OrElse IsBound Then Throw New InvalidOperationException("التحقق متاح للتجربة الجديدة فقط.")
         ' The saved draft is reused only when no trial is pending. A pending trial always
@@ -294,7 +294,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
         ByVal phone As String, ByVal country As String, ByVal cancellation As CancellationToken, _
         Optional ByVal companyName As String = Nothing, Optional ByVal sendRequestId As Guid? = Nothing) _
         As Task(Of VelratoCloudTrialPhoneChallenge)
-        RequireSilaOnline()
+        RequireVelratoOnline()
         Return RequestAsync(Of VelratoCloudTrialPhoneChallenge)(HttpMethod.Post, "v1/trial-phone/request", _
             New With {.Phone = phone, .CountryCode = country, .CompanyName = companyName, _
                 .SendRequestId = sendRequestId, .Fingerprint = context.Fingerprint, _
@@ -303,7 +303,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
     Public Shared Function VerifyTrialPhoneAsync(ByVal context As VelratoCloudTrialPhoneContext, _
         ByVal challenge As Guid, ByVal code As String, ByVal cancellation As CancellationToken) _
         As Task(Of SilaCloudTrialPhoneProof)
-        RequireSilaOnline()
+        RequireVelratoOnline()
         Return RequestAsync(Of SilaCloudTrialPhoneProof)(HttpMethod.Post, "v1/trial-phone/verify", _
             New With {.ChallengeId = challenge, .Code = code, .Fingerprint = context.Fingerprint, _
                 .RequestId = context.RequestId, .RequestNonce = context.RequestNonce}, cancellation, ServiceUrl, Nothing)
