@@ -195,6 +195,6 @@ Public NotInheritable Class SilaUpdateProductPolicy
     End Sub
 
     Public Shared Function IsSilaProduct() As Boolean
-        Return String.Equals(Convert.ToString(SystemTypeName), Convert.ToString(SilaName), StringComparison.OrdinalIgnoreCase)
+        Return String.Equals(Convert.ToString(SystemTypeName), Convert.ToString(VelratoName), StringComparison.OrdinalIgnoreCase)
     End Function
 End Class

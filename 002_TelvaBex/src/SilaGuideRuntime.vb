@@ -28,7 +28,7 @@ Public NotInheritable Class SilaGuideRuntime
         Dim system As String = Convert.ToString(SystemTypeName)
         ' Names are compared case-insensitively. If neither edition matches, Product is left
         ' unset.
-        If String.Equals(system, Convert.ToString(SilaName), StringComparison.OrdinalIgnoreCase) Then
+        If String.Equals(system, Convert.ToString(VelratoName), StringComparison.OrdinalIgnoreCase) Then
             audience.Product = "Sila"
         ElseIf String.Equals(system, Convert.ToString(PelvatixName), StringComparison.OrdinalIgnoreCase) Then
             audience.Product = "Pelvatix"

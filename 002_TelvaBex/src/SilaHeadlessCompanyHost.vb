@@ -219,8 +219,8 @@ Friend NotInheritable Class SilaHeadlessCompanyHost
         ' The Sila name is checked first, so it wins when both names appear. If neither appears,
         ' SystemTypeName stays unchanged.
         Dim regpack As String = config.RegistryDatabase & "|" & _database
-        If regpack.IndexOf(TelvaBexModule.SilaName, StringComparison.OrdinalIgnoreCase) >= 0 Then
-            TelvaBexModule.SystemTypeName = TelvaBexModule.SilaName
+        If regpack.IndexOf(TelvaBexModule.VelratoName, StringComparison.OrdinalIgnoreCase) >= 0 Then
+            TelvaBexModule.SystemTypeName = TelvaBexModule.VelratoName
         ElseIf regpack.IndexOf(TelvaBexModule.PelvatixName, StringComparison.OrdinalIgnoreCase) >= 0 Then
             TelvaBexModule.SystemTypeName = TelvaBexModule.PelvatixName
         End If

@@ -21,7 +21,7 @@ Public NotInheritable Class SilaMarbleRuntime
             _schemaAvailable = row IsNot Nothing AndAlso row.Table.Columns.Contains("MarbleSchemaReady") AndAlso
                                Not row.IsNull("MarbleSchemaReady") AndAlso Convert.ToInt32(row("MarbleSchemaReady")) = 1 AndAlso
                                row.Table.Columns.Contains("MarbleCatalogVersion")
-            _enabled = ResolveEnabled(Convert.ToString(TelvaBexModule.SystemTypeName), Convert.ToString(TelvaBexModule.SilaName), row)
+            _enabled = ResolveEnabled(Convert.ToString(TelvaBexModule.SystemTypeName), Convert.ToString(TelvaBexModule.VelratoName), row)
             _catalogVersion = If(_schemaAvailable AndAlso Not row.IsNull("MarbleCatalogVersion"), Convert.ToInt64(row("MarbleCatalogVersion")), 0L)
         End SyncLock
     End Sub

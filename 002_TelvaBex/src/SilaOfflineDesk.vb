@@ -348,7 +348,7 @@ Friend NotInheritable Class SilaOfflineDesk
             .AppCode = Convert.ToString(My.Settings.ApplicationName_).Trim(),
             .DeviceFingerprintProvider = Function() TelvaBex.SilaActivationRuntime.GetCurrentDeviceFingerprint(),
             .MachineHashProvider = Function() MachineHash(),
-            .SilaProductName = Convert.ToString(SilaName),
+            .SilaProductName = Convert.ToString(VelratoName),
             .SavedStatePrecedesCloneMark =
                 Function(savedState) SilaDeviceIdentity.SavedStatePrecedesCloneMark(SilaDeviceIdentity.CloneDetectedAtUtc, savedState)
         }
