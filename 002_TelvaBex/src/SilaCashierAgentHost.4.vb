@@ -286,7 +286,7 @@ Partial Friend NotInheritable Class SilaCashierAgentHost
     Private Shared Function PostJson(url As String, body As JObject) As HttpResult
         Dim result As New HttpResult()
         Try
-            Using content As New StringContent(body.ToString(Formatting.None), Encoding.UTF8, "application/json")
+            Using content As New StringContent(body.ToString(Newtonsoft.Json.Formatting.None), Encoding.UTF8, "application/json")
                 Using response As HttpResponseMessage = _http.PostAsync(url, content).GetAwaiter().GetResult()
                     result.Status = CInt(response.StatusCode)
                     Dim text As String = response.Content.ReadAsStringAsync().GetAwaiter().GetResult()

@@ -25,7 +25,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
         ' auto-correction on.
         c.AutoCorrect = Not legacyOnly AndAlso (c.AcceptedValueOnlyIds.Count > 0 OrElse SilaManufacturingAutoCorrection.EnabledWithin(con, tx))
         If Exists(con, tx, "TblManufacturingSourceRevision") AndAlso Query(con, tx, "SELECT TOP(1) RevisionID FROM dbo.TblManufacturingSourceRevision WITH(HOLDLOCK) WHERE ParentFatoraID=@id AND ParentDocumentType=@sheet", "@id", invoice, "@sheet", sheet).Rows.Count > 0 Then c.Issues.Add("توجد مراجعة أحدث محفوظة؛ افتحها بدلاً من تعديل أصلها التاريخي.")
-        For Each g In c.AcceptedRows.Rows.Cast(Of DataRow)().Where(Function(r) L(r, "FormType") <> 14 AndAlso L(r, "IsEntajRow") <> 1).GroupBy(Function(r) String.Join(":", {L(r, "OriginFatoraID"), L(r, "OriginDocumentType"), L(r, "SourceFatoraID"), L(r, "SourceDocumentType"), L(r, "SourceMovementID"), L(r, "SourceJardSessionLineID"), L(r, "EventKind")}))
+        For Each g In c.AcceptedRows.Rows.Cast(Of DataRow)().Where(Function(r) L(r, "FormType") <> 14 AndAlso L(r, "IsEntajRow") <> 1).GroupBy(Function(r) String.Join(":", New Long() {L(r, "OriginFatoraID"), L(r, "OriginDocumentType"), L(r, "SourceFatoraID"), L(r, "SourceDocumentType"), L(r, "SourceMovementID"), L(r, "SourceJardSessionLineID"), L(r, "EventKind")}))
             ' A group that nets to zero in both quantity and signed value was fully withdrawn. Any
             ' remainder blocks planning instead of stacking a partial new effect.
             If g.Sum(Function(r) N(r, "KmiaShra") - N(r, "KmiaPay")) = 0D AndAlso g.Sum(Function(r) N(r, "SignedValue")) = 0D Then Continue For

@@ -130,7 +130,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
                 AppendEffectiveLifecycleRow(builder, headerRow)
             Next
         End If
-        For Each sql In {"SELECT * FROM dbo.TblFatoraHaraka WITH(HOLDLOCK) WHERE FatoraID=@id AND DocumentType=@sheet ORDER BY IDNumber",
+        For Each sql As String In {"SELECT * FROM dbo.TblFatoraHaraka WITH(HOLDLOCK) WHERE FatoraID=@id AND DocumentType=@sheet ORDER BY IDNumber",
                          "SELECT * FROM dbo.TblQaidNo WITH(HOLDLOCK) WHERE DocumentID=@id AND DocumentType=@sheet ORDER BY QaidID",
                          "SELECT * FROM dbo.TblQaid WITH(HOLDLOCK) WHERE DocumentID=@id AND DocumentType=@sheet ORDER BY IDNumber",
                          "SELECT * FROM dbo.TblInvoiceJournalCostLeg WITH(HOLDLOCK) WHERE FatoraID=@id AND DocumentType=@sheet ORDER BY JournalLineID"}

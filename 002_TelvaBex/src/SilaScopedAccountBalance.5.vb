@@ -186,6 +186,6 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
                                            ByVal ids As IEnumerable(Of Long),
                                            ByVal state As SilaScopedAccountBalanceState) As SilaScopedAccountBalanceBatchResult
         ' Every id gets the same state and empty values. Repeated ids make ToDictionary throw.
-        Return New SilaScopedAccountBalanceBatchResult(request, ids.ToDictionary(Function(id) id, Function(id) New SilaScopedAccountBalanceResult(request, id, state, ScopedAccountBalanceValues.Empty)))
+        Return New SilaScopedAccountBalanceBatchResult(request, ids.ToDictionary(Function(id) id, Function(id) New SilaScopedAccountBalanceResult(request, state, Nothing)))
     End Function
 End Class
