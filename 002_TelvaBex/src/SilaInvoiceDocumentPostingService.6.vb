@@ -70,7 +70,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         ' These snapshots are taken after the reversal but before the state update. The update
         ' must leave all four unchanged.
         Dim effectSnapshot = SilaInventoryValuationReplayService.CaptureSourceSnapshot(con, tx, request.FatoraID, request.SheetID)
-        Dim fiscalLineage = CaptureEffectiveLineage(con, tx, 0, 0)
+        Dim fiscalLineage = CaptureEffectiveLifecycleLineage(con, tx, 0, 0)
         Dim sourceDetails = CaptureEffectiveLifecycleSourceDetails(con, tx, request.FatoraID, request.SheetID, False)
         Dim effectiveLineage = CaptureEffectiveLifecycleLineage(con, tx, request.FatoraID, request.SheetID)
         ' Rows(0) throws if the header is gone. Any column that differs from the first read means
@@ -106,7 +106,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         Next
         ' Lineage spans the whole link table, so a change to any linked document, not only this
         ' one, aborts and rolls back the transaction.
-        If effectiveLineage <> CaptureEffectiveLifecycleLineage(con, tx, request.FatoraID, request.SheetID) OrElse sourceDetails <> CaptureEffectiveLifecycleSourceDetails(con, tx, request.FatoraID, request.SheetID, False) OrElse effectSnapshot <> SilaInventoryValuationReplayService.CaptureSourceSnapshot(con, tx, request.FatoraID, request.SheetID) OrElse fiscalLineage <> CaptureEffectiveLineage(con, tx, 0, 0) Then
+        If effectiveLineage <> CaptureEffectiveLifecycleLineage(con, tx, request.FatoraID, request.SheetID) OrElse sourceDetails <> CaptureEffectiveLifecycleSourceDetails(con, tx, request.FatoraID, request.SheetID, False) OrElse effectSnapshot <> SilaInventoryValuationReplayService.CaptureSourceSnapshot(con, tx, request.FatoraID, request.SheetID) OrElse fiscalLineage <> CaptureEffectiveLifecycleLineage(con, tx, 0, 0) Then
             Throw New DBConcurrencyException("غيرت دورة المصدر أثراً أو قيداً أو عداً تاريخياً؛ يلزم التراجع الكامل.")
         End If
         ' Authorization is repeated at the "Final" stage against the row as updated.

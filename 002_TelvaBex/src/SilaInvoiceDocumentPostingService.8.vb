@@ -311,7 +311,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
 
         ' Lineage is captured before the new document exists and compared at the end using the new
         ' document's ids.
-        Dim sourceLineage = CaptureEffectiveLineage(con, tx, 0, 0)
+        Dim sourceLineage = CaptureEffectiveLifecycleLineage(con, tx, 0, 0)
         Dim sourceHistory = history.ToString()
         Dim sheetBefore = New StringBuilder()
         AppendSnapshotRow(sheetBefore, sheetRows.Rows(0),
@@ -646,7 +646,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         AppendSnapshotRow(numberAfterText, numberAfter.Rows(0),
                           numberAfter.Columns.Cast(Of DataColumn)().Select(Function(column) column.ColumnName))
         If numberBefore.ToString() <> numberAfterText.ToString() OrElse
-           CaptureEffectiveLineage(con, tx, nativeInvoiceId, destinationSheet) <> sourceLineage Then
+           CaptureEffectiveLifecycleLineage(con, tx, nativeInvoiceId, destinationSheet) <> sourceLineage Then
             Throw New DBConcurrencyException(
                 "تغير الترقيم أو خط التصحيحات السابق؛ يلزم التراجع الكامل.")
         End If
