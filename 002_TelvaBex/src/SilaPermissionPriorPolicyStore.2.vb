@@ -43,7 +43,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
                 If expectedVersion <> loadedVersion Then Throw Invalid("CURRENT_INTENT_STALE_PROFILE")
             Next
         End If
-        Dim permissionRequest As SilaPermissionV2Repository.SilaFullPermissionRequest =
+        Dim permissionRequest As SilaPermissionFullGrantCommandStamp =
             If(context Is Nothing, Nothing, context.FullCommand)
         Dim priorRecords = IndexMetadata(ReadTable(connection, transaction, SeededTable))
         Dim roleGroupToken As String = expected.RoleInstance.ToString("N")
