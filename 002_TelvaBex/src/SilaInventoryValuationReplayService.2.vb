@@ -161,7 +161,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
                     End If
                     If result.Manufacturing.ContainsKey(manufacturingKey) Then
                         ' Expects exactly one output per movement ID.
-                        Dim output = result.Manufacturing(manufacturingKey).Outputs.Single(Function(item) item.MovementID = L(row, "IDNumber"))
+                        Dim output = result.Manufacturing(manufacturingKey).Outputs.Single(Function(item) item.OutputLineID = L(row, "IDNumber"))
                         costTotal = output.InventoryCostTotal
                         rowUnitCost = output.UnitCost
                     End If

@@ -36,9 +36,9 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
             For Each output As SilaManufacturingBatchOutput In result.Outputs
                 ValidateOutput(con, tx, output)
                 ValidateDemandCapacity(con, tx, invoice, sheet, output)
-                ' First throws when no stored output has this Identifier, which stops the save
+                ' First throws when no stored output has this OutputLineID, which stops the save
                 ' before anything is written for that product.
-                Dim original As SilaManufacturingBatchOutput = current.Outputs.First(Function(row) row.Identifier = output.Identifier)
+                Dim original As SilaManufacturingBatchOutput = current.Outputs.First(Function(row) row.OutputLineID = output.OutputLineID)
 
                 GuardOutputStorePermission(con, tx, sheet, header, output, original)
 

@@ -145,7 +145,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
         ElseIf IsCurrencyMode(doc.Mode) Then
             ' The chosen account's currency overrides the document currency. The stored rate
             ' replaces the typed one unless the user may type rates.
-            Dim pair = If(book Is Nothing, Nothing, CurrencySideAccounts(book, 1).FirstOrDefault(Function(x) x.Id = doc.AccountId))
+            Dim pair = If(book Is Nothing, Nothing, CurrencySideAccounts(book, 1).FirstOrDefault(Function(x) x.AccountId = doc.AccountId))
             If pair IsNot Nothing Then
                 doc.CurrencyId = pair.CurrencyId
                 If Not CanTypeRate Then doc.Rate = StoredRate(pair.CurrencyId)

@@ -113,7 +113,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
         If IsCurrencyMode(doc.Mode) Then
             ' A currency account or cash box that the new book does not offer is reset.
             If doc.CurrencyAccountId > 0 AndAlso
-               CurrencySideAccounts(book, 1).All(Function(side) side.Id <> doc.CurrencyAccountId) Then
+               CurrencySideAccounts(book, 1).All(Function(side) side.AccountId <> doc.CurrencyAccountId) Then
                 SetCurrencyAccount(doc, 0)
             End If
             Dim boxes = CurrencyCashBoxes(book)
