@@ -224,7 +224,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
             ' runs.
             Dim nextSeq As Long = store.ReservedSeq + 1
             Dim ref As String = nextSeq.ToString(Globalization.CultureInfo.InvariantCulture) & "-" & store.Device.DeviceCode
-            Dim payload As String = BuildBody(doc, ref, SilaOfflineSeal.TruncateToSecond(Date.UtcNow),
+            Dim payload As String = BuildBodyCore(doc, ref, SilaOfflineSeal.TruncateToSecond(Date.UtcNow),
                                     localDate, approve)
             ' Each capture gets a fresh GUID as its request id. CardIsNamed later looks for this
             ' id inside other payloads.
@@ -287,7 +287,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
             ' number. The message quotes the first and last of these.
             Dim nextSeq As Long = store.ReservedSeq + 1
             Dim ref As String = nextSeq.ToString(Globalization.CultureInfo.InvariantCulture) & "-" & store.Device.DeviceCode
-            Dim payload As String = BuildBody(piece, ref, SilaOfflineSeal.TruncateToSecond(Date.UtcNow),
+            Dim payload As String = BuildBodyCore(piece, ref, SilaOfflineSeal.TruncateToSecond(Date.UtcNow),
                                     localDate, False)
             ' If a later part throws, the earlier parts have already gone through Capture and
             ' AddToDay. Save's handler then reports the whole save as Failed.
