@@ -364,7 +364,7 @@ Public NotInheritable Class SilaNumberGlobalHooks
             ' Either case reuses the cached snapshot, and the scan is skipped if nothing is cached
             ' yet.
             If cancellation.CanBeCanceled AndAlso
-               SilaCompanyLinkState.Status <> SilaCloudSyncState.Done OrElse
+               SilaCompanyLinkState.Status <> SilaCompanyLinkStatus.Online OrElse
                DateTime.UtcNow < _branchRetryUtc Then
                 snapshot = _branchSnapshot
                 If snapshot Is Nothing Then Return
