@@ -42,6 +42,17 @@ Public NotInheritable Class SilaPermissionPriorMetadata
             Return fieldsValue
         End Get
     End Property
+    ' Parse admits only records of the current protocol version in the complete state.
+    Public ReadOnly Property State As String
+        Get
+            Return If(fieldsValue.ContainsKey("state"), fieldsValue("state"), String.Empty)
+        End Get
+    End Property
+    Public ReadOnly Property IsCurrent As Boolean
+        Get
+            Return fieldsValue.ContainsKey("v") AndAlso fieldsValue("v") = SilaPermissionPriorPolicy.ProtocolVersion.ToString(Globalization.CultureInfo.InvariantCulture)
+        End Get
+    End Property
 End Class
 
 Public NotInheritable Class SilaPermissionCompanyEditStamp

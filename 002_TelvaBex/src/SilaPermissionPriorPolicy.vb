@@ -9,6 +9,8 @@ Imports System.Text
 Public NotInheritable Class SilaPermissionPriorPolicy
     Public Const ProtocolVersion As Integer = 1
     Public Const MaximumPayloadLength As Integer = 1024
+    ''' <summary>The state of a complete record, the only one Parse accepts.</summary>
+    Public Const ActiveState As String = "C"
     Public Const MetadataRoot As String = "__sila_perm_meta/"
     Public Const MetadataPrefix As String = "__sila_perm_meta/v1/"
     Public Const NativeInstanceColumn As String = "PermissionInstanceID"

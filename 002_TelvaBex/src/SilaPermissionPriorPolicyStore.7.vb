@@ -65,8 +65,8 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
         ' the current one, so entries tied to an earlier instance are removed.
         For Each old As SilaPermissionPriorMetadata In metadata.Values.Where(
             Function(item)
-                Return item.ScopeNo = 1 AndAlso item.Fields.ContainsKey("g") AndAlso
-                       item.PrincipalNo = groupNo AndAlso item.Fields("g") <> roleInstance
+                Return item.PrincipalType = 1 AndAlso item.Fields.ContainsKey("g") AndAlso
+                       item.PrincipalID = groupNo AndAlso item.Fields("g") <> roleInstance
             End Function)
             Using command As New SqlCommand(
                 "DELETE dbo.TblSecurityDataScope WHERE PrincipalType=1 AND PrincipalID=@group AND ResourceKey=@key",

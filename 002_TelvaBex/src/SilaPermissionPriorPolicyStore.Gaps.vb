@@ -1,0 +1,21 @@
+Imports System.Globalization
+
+Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
+    ' The metadata rows of the seeded table, parsed and keyed as IndexPrefix & storage key (the
+    ' form RequireRecord looks up). Ordinary scope rows are passed over; a row Parse refuses
+    ' throws, and so does a repeated key.
+    Private Shared Function IndexMetadata(scopes As DataTable) As Dictionary(Of String, SilaPermissionPriorMetadata)
+        Dim index As New Dictionary(Of String, SilaPermissionPriorMetadata)(StringComparer.Ordinal)
+        If Not HasColumns(scopes, "PrincipalType", "PrincipalID", "ResourceKey", "ProfileVersion", "LegacyCompat") Then Return index
+        For Each row As DataRow In scopes.Rows
+            Dim resourceKey = Convert.ToString(row("ResourceKey"), CultureInfo.InvariantCulture)
+            If Not SilaPermissionPriorPolicy.IsMetadataKey(resourceKey) Then Continue For
+            Dim principalType = Convert.ToInt32(row("PrincipalType"), CultureInfo.InvariantCulture)
+            Dim principalID = Convert.ToInt64(row("PrincipalID"), CultureInfo.InvariantCulture)
+            index.Add(IndexPrefix(principalType, principalID) & resourceKey,
+                      SilaPermissionPriorPolicy.Parse(resourceKey, Convert.ToString(row("LegacyCompat"), CultureInfo.InvariantCulture),
+                                                      principalType, principalID, Convert.ToInt32(row("ProfileVersion"), CultureInfo.InvariantCulture)))
+        Next
+        Return index
+    End Function
+End Class
