@@ -28,7 +28,7 @@ Friend NotInheritable Class SilaInventoryReportQueryPolicy
     ''' </summary>
     Public Shared Function TryReadDocumentTypeValue(selectedItem As Object, ByRef documentType As Integer) As Boolean
         documentType = 0
-        Dim listItem = TryCast(selectedItem, EvnolorLibalary.MyList1)
+        Dim listItem = TryCast(selectedItem, PrivaFen.MainLibalary.EvnolorLibalary.MyList1)
         If listItem Is Nothing Then Return False
         Dim parsedValue As Integer
         ' Non-numeric, zero or negative values are refused, so the display text is never used as

@@ -18,4 +18,10 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
         Next
         Return index
     End Function
+
+    ' A decision record is a role's FK record (the kind that carries key, origin and cmd) bound
+    ' to the given role instance.
+    Private Shared Function IsDecisionRecord(record As SilaPermissionPriorMetadata, roleInstance As String) As Boolean
+        Return record.Kind = "FK" AndAlso record.PrincipalType = 1 AndAlso record.Fields("r") = roleInstance
+    End Function
 End Class
