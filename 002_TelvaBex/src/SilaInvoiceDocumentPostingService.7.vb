@@ -18,7 +18,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
             Dim movements = Query(con, tx, "SELECT * FROM dbo.TblFatoraHaraka WITH(HOLDLOCK) WHERE FatoraID=@id AND DocumentType=@sheet ORDER BY IDNumber", "@id", row("NativeFatoraID"), "@sheet", row("NativeDocumentType"))
             ' HOLDLOCK keeps range locks until the transaction ends, so rows checked here cannot
             ' change or be inserted before commit.
-            If allLinks.Rows.Count <> links.Rows.Count OrElse movements.Rows.Count <> links.Rows.Count OrElse allLinks.Rows.Cast(Of DataRow)().Any(Function(item) Not Equals(item("SourceRevision"), request.ApprovedRevision)) Then Throw New DBConcurrencyException("نتيجة التصحيح مسجلة ولكن روابطها غير مكتملة؛ لا تعِد إنشاءها.")
+            If allLinks.Rows.Count <> links.Rows.Count OrElse movements.Rows.Count <> links.Rows.Count OrElse allLinks.Rows.Cast(Of DataRow)().Any(Function(item) Not Equals(item("SourceRevision"), revision)) Then Throw New DBConcurrencyException("نتيجة التصحيح مسجلة ولكن روابطها غير مكتملة؛ لا تعِد إنشاءها.")
             ' Together with the equal counts above, each saved movement must be matched by exactly
             ' one link.
             If Not New HashSet(Of Long)(movements.Rows.Cast(Of DataRow)().[Select](Function(item) CLng(item("IDNumber")))).SetEquals(links.Rows.Cast(Of DataRow)().[Select](Function(item) CLng(item("NativeMovementID")))) Then Throw New DBConcurrencyException("مجموعة حركات النتيجة المحفوظة لا تطابق روابطها؛ لا تعِد إنشاءها.")
