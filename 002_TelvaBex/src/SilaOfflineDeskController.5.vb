@@ -290,9 +290,9 @@ Partial Public NotInheritable Class SilaOfflineDeskController
         End If
 
         Dim box = store.Device.DeviceCode
-        ' The store supplies the sequence and time for the new body. The device code is written
-        ' into the body as the box.
-        Dim replaced = store.Replace(doc.EditOfSeq, KindText(doc.Mode), Function(seq, time) SerializeBody(doc, seq, time, box, approve), CInt(_userNo), CInt(_snapshot.BranchId), localDate, _appVersion)
+        ' The store supplies the sequence and time for the new body; the device code follows the sequence in its
+        ' ref, "seq-device", as for a new capture.
+        Dim replaced = store.Replace(doc.EditOfSeq, KindText(doc.Mode), Function(seq, time) BuildBodyCore(doc, seq.ToString(Globalization.CultureInfo.InvariantCulture) & "-" & box, time, localDate, approve), CInt(_userNo), CInt(_snapshot.BranchId), localDate, _appVersion)
 
         Dim entry As SilaOfflineEntry = Nothing
         Select Case replaced.Status
