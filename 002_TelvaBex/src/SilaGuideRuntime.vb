@@ -28,7 +28,7 @@ Public NotInheritable Class SilaGuideRuntime
         Dim system As String = Convert.ToString(SystemTypeName)
         ' Names are compared case-insensitively. If neither edition matches, Product is left
         ' unset.
-        If String.Equals(system, Convert.ToString(SilaName), StringComparison.OrdinalIgnoreCase) Then
+        If String.Equals(system, Convert.ToString(VelratoName), StringComparison.OrdinalIgnoreCase) Then
             audience.Product = "Sila"
         ElseIf String.Equals(system, Convert.ToString(PelvatixName), StringComparison.OrdinalIgnoreCase) Then
             audience.Product = "Pelvatix"
@@ -151,7 +151,7 @@ Public NotInheritable Class SilaGuideRuntime
             ' With no topic, the guide opens in its not-found state rather than failing.
             OpenContext(context, topic, topic Is Nothing)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذّر فتح دليل المستخدم.",
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذّر فتح دليل المستخدم.",
                 ex, "SilaGuideRuntime.OpenFor", Nothing,
                 "تعذّر فتح دليل المستخدم: " & ex.Message,
                 MessageBoxIcon.Asterisk, "")
