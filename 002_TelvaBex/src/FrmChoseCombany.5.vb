@@ -55,7 +55,7 @@ Partial Public Class FrmChoseCombany
 
         Dim bindingProfile = profile
         ' Runs the binding check on the thread pool, off the UI thread.
-        Dim bindingVerdict = Await Task.Run(Function() SilaBranchBinding.Inspect(bindingProfile))
+        Dim bindingVerdict = Await Task.Run(Function() SilaBranchBinding.GuardOpen("open", bindingProfile))
         ' Only Other refuses. Every other verdict continues to the local open.
         If bindingVerdict = SilaBranchBinding.Verdict.Other Then
             VelratoOfflineDialogs.NoticeOne(Me, "العودة إلى العمل المتصل",

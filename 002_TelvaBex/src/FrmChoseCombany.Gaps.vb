@@ -1,3 +1,6 @@
+Imports System.Data.SqlClient
+Imports DevExpress.XtraEditors
+
 Partial Public Class FrmChoseCombany
 
     ''' <summary>The connection values the selector starts from (saved, or the defaults).</summary>
@@ -25,4 +28,69 @@ Partial Public Class FrmChoseCombany
         Return SilaCompanyRegistryLoadCoordinator.Load(Function() LoadCompanyRegistryTable(connectionString),
                                                        AddressOf ClassifyCompanyRegistryFailure, Nothing)
     End Function
+
+    Private Sub BtnNewDB_Click(sender As Object, e As EventArgs) Handles BtnNewDB.Click
+        If SilaCloudRuntime.IsOnline Then
+            CreateCloudCompany()
+            Return
+        End If
+        Using newCompany As New FrmNewCompany()
+            newCompany.ShowDialog(Me)
+        End Using
+        show_company()
+    End Sub
+
+    ''' <summary>Renames the focused company in the registry.</summary>
+    Private Sub BtnEditDB_Click(sender As Object, e As EventArgs) Handles BtnEditDB.Click
+        Dim databaseName = FocusedCompanySupportValue("databasename")
+        If databaseName = "" Then Return
+        Using editor As New Frm_UpdateNameCompany()
+            editor.COMPANY.Text = FocusedCompanySupportValue("COMPANY")
+            editor.databasename.Text = databaseName
+            editor.txt_database.Text = databaseName
+            editor.ShowDialog(Me)
+        End Using
+        show_company()
+    End Sub
+
+    ''' <summary>Takes the focused company off the registry; its database stays on the server.</summary>
+    Private Sub BtnDeleteDB_Click(sender As Object, e As EventArgs) Handles BtnDeleteDB.Click
+        Dim databaseName = FocusedCompanySupportValue("databasename")
+        If databaseName = "" OrElse XtraMessageBox.Show(Me, "حذف الشركة «" & FocusedCompanySupportValue("COMPANY") & "» من قائمة الشركات؟", "حذف الشركة",
+                                                         MessageBoxButtons.YesNo, MessageBoxIcon.Warning) <> DialogResult.Yes Then Return
+        Try
+            Using cn As New SqlConnection(BuildCompanyRegistryConnectionString()),
+                  cmd As New SqlCommand("DELETE FROM dbo.COMPANY WHERE databasename=@databasename", cn)
+                cmd.Parameters.AddWithValue("@databasename", databaseName)
+                cn.Open()
+                cmd.ExecuteNonQuery()
+            End Using
+        Catch ex As Exception
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر حذف الشركة.", ex, "FrmChoseCombany.BtnDeleteDB_Click", Me, ex.Message, MessageBoxIcon.Error, "")
+        End Try
+        show_company()
+    End Sub
+
+    Private Sub BtnSQL_Click(sender As Object, e As EventArgs) Handles BtnSQL.Click
+        Using connect As New FrmConnectServer()
+            connect.ShowDialog(Me)
+        End Using
+        show_company()
+    End Sub
+
+    Private Sub BtnUpdate_Click(sender As Object, e As EventArgs) Handles BtnUpdate.Click
+        Using check As New FrmCheckUpdate() With {.PrepareLicenseForCheck = _companySelectionLicenseLoader}
+            check.ShowDialog(Me)
+        End Using
+    End Sub
+
+    Private Sub BtnHelp_Click(sender As Object, e As EventArgs) Handles BtnHelp.Click
+        If Not TryPrepareCompanySelectionSupportIdentity() Then Return
+        ZaldaTorRuntime.Open(Me, ZaldaTorEntryPoint.Login, FocusedCompanySupportValue("databasename"), FocusedCompanySupportValue("COMPANY"))
+    End Sub
+
+    ''' <summary>Enter opens the focused company as a double-click does.</summary>
+    Private Sub GridView1_KeyDown(sender As Object, e As KeyEventArgs) Handles GridView1.KeyDown
+        If e.KeyCode = Keys.Enter Then GridView1_DoubleClick(sender, e)
+    End Sub
 End Class

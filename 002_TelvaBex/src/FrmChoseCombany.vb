@@ -239,7 +239,7 @@ Partial Public Class FrmChoseCombany
         End If
 
         Dim databaseName As String = Convert.ToString(GridView1.GetFocusedRowCellValue("databasename"))
-        Return SilaCloudRuntime.Profile.Companies.FirstOrDefault(Function(company) company.Database = databaseName)
+        Return SilaCloudRuntime.Profile.Companies.FirstOrDefault(Function(company) company.DatabaseName = databaseName)
 
     End Function
 
@@ -333,7 +333,7 @@ Partial Public Class FrmChoseCombany
 
             Dim databaseName As String = Convert.ToString(GridView1.GetFocusedRowCellValue("databasename"))
             Dim focusedCompany As SilaCloudCompany = SilaCloudRuntime.Profile.Companies.
-                FirstOrDefault(Function(company) company.Database = databaseName)
+                FirstOrDefault(Function(company) company.DatabaseName = databaseName)
 
             If focusedCompany IsNot Nothing Then
 

@@ -1,3 +1,5 @@
+Imports DevExpress.XtraEditors
+
 ' Members of the login form that its pieces and the startup coordinator call.
 Partial Public Class FrmLogin
 
@@ -50,4 +52,98 @@ Partial Public Class FrmLogin
         Return VelratoReadOnlyDataLoader.ExecuteDataTable(sql)
     End Function
 
+    ''' <summary>The cacheable sign-in reads of User_Setting, Prog_Setting and Tree_Setting, fetched in one round trip.</summary>
+    Private Function LoginPrefetchEntries() As IEnumerable(Of KeyValuePair(Of String, String))
+        Return {
+            New KeyValuePair(Of String, String)("Login.UserSecurity|" & UserNo.Text.Trim, "SELECT * FROM TblSecurity a JOIN TblUser b ON a.GroupNo=b.GroupNo WHERE b.UserNo=N'" & UserNo.Text.Trim.Replace("'", "''") & "'"),
+            New KeyValuePair(Of String, String)("Login.TblProgSetting.Global", "SELECT TOP(1) * FROM TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber"),
+            New KeyValuePair(Of String, String)("Login.TblTreeStatic.All", "SELECT * FROM TblTreeStatic")}
+    End Function
+
+    ''' <summary>The stored password of the user number typed, or Nothing when there is no such user.</summary>
+    Private Function StoredUserPassword() As Object
+        Using cmd As New SqlClient.SqlCommand("SELECT UserPassword FROM TblUser WHERE UserNo=@UserNo", OBJ.SQLconn)
+            cmd.Parameters.AddWithValue("@UserNo", UserNo.Text.Trim())
+            Return cmd.ExecuteScalar()
+        End Using
+    End Function
+
+    ''' <summary>Signs in when the user number and password match TblUser; otherwise stays on the password box.</summary>
+    Private Sub BtnEnter_Click(sender As Object, e As EventArgs) Handles BtnEnter.Click
+        If _maintenanceStop OrElse UserNo.Text.Trim() = "" Then Return
+        Dim stored = StoredUserPassword()
+        If stored Is Nothing OrElse Not String.Equals(Convert.ToString(stored), UserPass.Text, StringComparison.Ordinal) Then
+            Opacity = 1
+            XtraMessageBox.Show(Me, "رقم المستخدم أو كلمة المرور غير صحيحة", "تسجيل الدخول", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            UserPass.Select()
+            UserPass.SelectAll()
+            Return
+        End If
+        User = UserNo.Text.Trim()
+        UserCaption = UserName.Text
+        Sys_Logging()
+    End Sub
+
+    ''' <summary>The preset sign-in Load defers: it runs the Enter button with the preset password.</summary>
+    Private Sub SilentSignInNow()
+        BtnEnter_Click(BtnEnter, EventArgs.Empty)
+    End Sub
+
+    Private Sub BtnClose_Click(sender As Object, e As EventArgs) Handles BtnClose.Click
+        DialogResult = DialogResult.Cancel
+        Close()
+    End Sub
+
+    ''' <summary>Sets a new password for the user once the current one is confirmed.</summary>
+    Private Sub BtnChangePass_Click(sender As Object, e As EventArgs) Handles BtnChangePass.Click
+        Dim stored = StoredUserPassword()
+        If stored Is Nothing OrElse Not String.Equals(Convert.ToString(stored), UserPass.Text, StringComparison.Ordinal) Then
+            XtraMessageBox.Show(Me, "أدخل رقم المستخدم وكلمة المرور الحالية أولًا", "تغيير كلمة المرور", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Return
+        End If
+        Dim newPassword = XtraInputBox.Show(Me, "كلمة المرور الجديدة", "تغيير كلمة المرور", "")
+        If String.IsNullOrEmpty(newPassword) Then Return
+        Using cmd As New SqlClient.SqlCommand("UPDATE TblUser SET UserPassword=@UserPassword WHERE UserNo=@UserNo", OBJ.SQLconn)
+            cmd.Parameters.AddWithValue("@UserPassword", newPassword)
+            cmd.Parameters.AddWithValue("@UserNo", UserNo.Text.Trim())
+            cmd.ExecuteNonQuery()
+        End Using
+        UserPass.Text = newPassword
+    End Sub
+
+    Private Sub BtnShowPass_Click(sender As Object, e As EventArgs) Handles BtnShowPass.Click
+        UserPass.Properties.UseSystemPasswordChar = Not UserPass.Properties.UseSystemPasswordChar
+    End Sub
+
+    ''' <summary>The number pad types into the user-number or password box that last had focus.</summary>
+    Private Sub NumberPad_Click(sender As Object, e As EventArgs) Handles Btn0.Click, Btn1.Click, Btn2.Click, Btn3.Click, Btn4.Click, Btn5.Click, Btn6.Click, Btn7.Click, Btn8.Click, Btn9.Click, BtnDel.Click
+        Dim target As TextEdit = If(TryCast(FormActiveControl, TextEdit), UserPass)
+        If sender Is BtnDel Then
+            If target.Text.Length > 0 Then target.Text = target.Text.Substring(0, target.Text.Length - 1)
+        Else
+            target.Text &= CType(sender, SimpleButton).Text
+        End If
+        target.Select()
+        target.SelectionStart = target.Text.Length
+    End Sub
+
+    Private Sub EntryField_Enter(sender As Object, e As EventArgs) Handles UserNo.Enter, UserPass.Enter
+        FormActiveControl = sender
+    End Sub
+
+    Private Sub BtnPriceCheacker_Click(sender As Object, e As EventArgs) Handles BtnPriceCheacker.Click
+        Using barcodeReader As New FrmBarcodeReader()
+            barcodeReader.ShowDialog(Me)
+        End Using
+    End Sub
+
+    Private Sub BtnBackUp_Click(sender As Object, e As EventArgs) Handles BtnBackUp.Click
+        Using backup As New FrmBackup()
+            backup.ShowDialog(Me)
+        End Using
+    End Sub
+
+    Private Sub BtnHelp_Click(sender As Object, e As EventArgs) Handles BtnHelp.Click
+        ZaldaTorRuntime.Open(Me, ZaldaTorEntryPoint.Login, Convert.ToString(DataBaseName), SysCompanyName)
+    End Sub
 End Class

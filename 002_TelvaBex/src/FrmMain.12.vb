@@ -14,7 +14,7 @@ Partial Public Class FrmMain
     Private Sub SynchronizeWorkspaceFloatingForms(activeRoot As Form)
         ' Hide, Show and Activate raise activation and size events that can call back in here. The
         ' flag stops that nested pass from running.
-        If Not UseVelratoWorkspace OrElse _workspaceSynchronizingFloatingForms Then Return
+        If Not UseSilaWorkspace OrElse _workspaceSynchronizingFloatingForms Then Return
 
         _workspaceSynchronizingFloatingForms = True
 
@@ -93,7 +93,7 @@ Partial Public Class FrmMain
     ''' modules do not block.
     ''' </summary>
     Private Sub UpdateWorkspaceInteractionState()
-        If Not UseVelratoWorkspace OrElse IsDisposed OrElse Disposing Then
+        If Not UseSilaWorkspace OrElse IsDisposed OrElse Disposing Then
             Return
         End If
 
@@ -126,7 +126,7 @@ Partial Public Class FrmMain
     End Sub
 
     Friend Sub PrepareWorkspaceOwnedForm(frm As Form, ownerForm As Form)
-        If UseVelratoWorkspace AndAlso frm IsNot Nothing AndAlso ownerForm IsNot Nothing Then
+        If UseSilaWorkspace AndAlso frm IsNot Nothing AndAlso ownerForm IsNot Nothing Then
             RememberWorkspaceFloatingWindowState(frm)
         End If
     End Sub
@@ -134,8 +134,8 @@ Partial Public Class FrmMain
     Private Sub ShowWorkspaceAwareForm(frm As Form, ownerForm As Form)
         If frm Is Nothing OrElse frm.IsDisposed Then Return
         ' A refused screen is disposed here and never shown.
-        If VelratoBranchMode.IsBranchDatabase Then
-            If VelratoBranchMode.RefuseScreen(frm, Me) Then
+        If SilaBranchMode.IsBranchDatabase Then
+            If SilaBranchMode.RefuseScreen(frm, Me) Then
                 frm.Dispose()
                 Return
             End If
@@ -143,7 +143,7 @@ Partial Public Class FrmMain
 
         Dim displayOwner = ownerForm
 
-        If UseVelratoWorkspace AndAlso TypeOf frm IsNot ISilaWorkspaceModuleRoot Then
+        If UseSilaWorkspace AndAlso TypeOf frm IsNot ISilaWorkspaceModuleRoot Then
             Dim selectedFloatingRoot = GetSelectedWorkspaceRoot()
             ' A command started within the last 4 seconds takes priority over the selected tab, so
             ' its window joins the module that issued it.
@@ -279,7 +279,7 @@ Partial Public Class FrmMain
             Return ReportStudioCommandAvailable()
         End If
 
-        Return VelratoPermissionEvaluator.EvaluateLegacyPermission(commandName, True).ExecuteAllowed
+        Return SilaPermissionEvaluator.EvaluateLegacyPermission(commandName, True).ExecuteAllowed
     End Function
 
     ''' <summary>
@@ -295,7 +295,7 @@ Partial Public Class FrmMain
     End Function
 
     Friend Sub ExecuteWorkspaceHomeCommandDirect(command As VelratoWorkspaceCommandDefinition)
-        If Not UseVelratoWorkspace OrElse Not CanExecuteWorkspaceShortcutCommand(command) Then Return
+        If Not UseSilaWorkspace OrElse Not CanExecuteWorkspaceShortcutCommand(command) Then Return
 
         EnsureWorkspaceHomeTab()
         If _workspaceHomeForm Is Nothing OrElse _workspaceHomeForm.IsDisposed Then Return
@@ -379,7 +379,7 @@ Partial Public Class FrmMain
     ''' window. A form mapped to a different root is re-attached.
     ''' </summary>
     Private Sub WorkspaceMdiAdoptionTimer_Tick(sender As Object, e As EventArgs)
-        If Not UseVelratoWorkspace Then
+        If Not UseSilaWorkspace Then
             If _workspaceMdiAdoptionTimer IsNot Nothing Then _workspaceMdiAdoptionTimer.Stop()
             ClearWorkspaceCommandAdoption()
             Exit Sub
@@ -517,7 +517,7 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub WorkspaceTabs_PageAdded(sender As Object, e As MdiTabPageEventArgs) Handles XtraTabbedMdiManager1.PageAdded
-        If Not UseVelratoWorkspace OrElse e.Page Is Nothing OrElse e.Page.MdiChild Is Nothing Then Exit Sub
+        If Not UseSilaWorkspace OrElse e.Page Is Nothing OrElse e.Page.MdiChild Is Nothing Then Exit Sub
 
         Dim frm = e.Page.MdiChild
         If ReferenceEquals(frm, _workspaceHomeForm) Then

@@ -44,7 +44,7 @@ Partial Public Class FrmMain
         End If
 
         ' Closing the last module form falls back to the home tab.
-        If UseVelratoWorkspace AndAlso _workspaceModuleForms.Count = 0 Then
+        If UseSilaWorkspace AndAlso _workspaceModuleForms.Count = 0 Then
             ShowWorkspaceHome()
         End If
 
@@ -142,12 +142,12 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub WorkspaceShellVisibilityChanged(ByVal sender As Object, ByVal e As EventArgs) Handles pnlNewShell.VisibleChanged
-        If Not UseVelratoWorkspace OrElse IsMainShellTransitioning Then Exit Sub
+        If Not UseSilaWorkspace OrElse IsMainShellTransitioning Then Exit Sub
         EnsureWorkspaceShellLayout()
     End Sub
 
     Private Sub WorkspaceMain_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Shown
-        If Not UseVelratoWorkspace Then Exit Sub
+        If Not UseSilaWorkspace Then Exit Sub
         ' BeginInvoke posts initialization to run after Shown returns, once the window is on
         ' screen.
         BeginInvoke(New MethodInvoker(AddressOf InitializeWorkspaceShellAfterShown))
@@ -156,7 +156,7 @@ Partial Public Class FrmMain
     Private Sub InitializeWorkspaceShellAfterShown()
         ' Checked again because the form may be disposed, or the mode switched, between posting
         ' and running.
-        If IsDisposed OrElse Not UseVelratoWorkspace Then Exit Sub
+        If IsDisposed OrElse Not UseSilaWorkspace Then Exit Sub
         EnsureWorkspaceShellLayout()
         EnsureWorkspaceSessionPrepared()
     End Sub
@@ -165,7 +165,7 @@ Partial Public Class FrmMain
         If IsDisposed Then Exit Sub
         ' Outside workspace mode the tabbed MDI manager is detached and its back color is no
         ' longer applied.
-        If Not UseVelratoWorkspace Then
+        If Not UseSilaWorkspace Then
             If XtraTabbedMdiManager1 IsNot Nothing Then XtraTabbedMdiManager1.Appearance.Options.UseBackColor = False
             If XtraTabbedMdiManager1 IsNot Nothing Then XtraTabbedMdiManager1.MdiParent = Nothing
             Exit Sub
@@ -217,7 +217,7 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub EnsureWorkspaceHomeTab()
-        If Not UseVelratoWorkspace OrElse IsDisposed Then Exit Sub
+        If Not UseSilaWorkspace OrElse IsDisposed Then Exit Sub
 
         SilaWorkspacePerformanceTrace.StartUiMonitoring(Me)
         If XtraTabbedMdiManager1 IsNot Nothing AndAlso Not ReferenceEquals(XtraTabbedMdiManager1.MdiParent, Me) Then
@@ -299,7 +299,7 @@ Partial Public Class FrmMain
         If keyData = (Keys.W Or Keys.Control Or Keys.Shift) Then
             CloseOpenTabs(Nothing)
             Return True
-        ElseIf UseVelratoWorkspace AndAlso keyData = (Keys.Home Or Keys.Control) Then
+        ElseIf UseSilaWorkspace AndAlso keyData = (Keys.Home Or Keys.Control) Then
             ShowWorkspaceHome()
             Return True
         End If
@@ -308,7 +308,7 @@ Partial Public Class FrmMain
     End Function
 
     Private Sub WorkspaceTabs_SelectedPageChanged(ByVal sender As Object, ByVal e As EventArgs) Handles XtraTabbedMdiManager1.SelectedPageChanged
-        If Not UseVelratoWorkspace OrElse IsMainShellTransitioning Then Exit Sub
+        If Not UseSilaWorkspace OrElse IsMainShellTransitioning Then Exit Sub
         If XtraTabbedMdiManager1.SelectedPage Is Nothing Then Exit Sub
 
         Dim selectedForm = XtraTabbedMdiManager1.SelectedPage.MdiChild
@@ -322,7 +322,7 @@ Partial Public Class FrmMain
     ''' reset and the duration is always traced.
     ''' </summary>
     Private Sub SynchronizeWorkspaceActiveSelection(ByVal selectedForm As Form)
-        If Not UseVelratoWorkspace OrElse selectedForm Is Nothing OrElse selectedForm.IsDisposed OrElse _workspaceSynchronizingSelection Then Exit Sub
+        If Not UseSilaWorkspace OrElse selectedForm Is Nothing OrElse selectedForm.IsDisposed OrElse _workspaceSynchronizingSelection Then Exit Sub
 
         _workspaceSynchronizingSelection = True
         Dim selectionWatch = Stopwatch.StartNew()
@@ -387,7 +387,7 @@ Partial Public Class FrmMain
     ''' </summary>
     Private Function IsWorkspaceShortcutRequestCurrent(ByVal requestVersion As Integer, ByVal sessionKey As VelratoWorkspaceShortcutSessionKey) As Boolean
         Return requestVersion = _workspaceShortcutRefreshVersion AndAlso
-            UseVelratoWorkspace AndAlso
+            UseSilaWorkspace AndAlso
             Not IsDisposed AndAlso
             sessionKey IsNot Nothing AndAlso
             sessionKey.IsCurrent() AndAlso
@@ -505,7 +505,7 @@ Partial Public Class FrmMain
             End If
         End If
 
-        Dim commandAccess = VelratoPermissionEvaluator.EvaluateLegacyPermission(route.SourceCommandName, True)
+        Dim commandAccess = SilaPermissionEvaluator.EvaluateLegacyPermission(route.SourceCommandName, True)
         If Not commandAccess.ExecuteAllowed Then Return Nothing
 
         ' Falls back to the raw module key when the module cannot be resolved.

@@ -174,7 +174,7 @@ Partial Public Class FrmMain
 
         ' Nothing is returned when execution is not permitted. Callers treat Nothing as a denial
         ' or as no action.
-        Dim permission As VelratoPermissionDecision = VelratoPermissionEvaluator.EvaluateLegacyPermission(sourceItem.Name, True)
+        Dim permission As VelratoPermissionDecision = SilaPermissionEvaluator.EvaluateLegacyPermission(sourceItem.Name, True)
         If Not permission.ExecuteAllowed Then
             Return Nothing
         End If
@@ -333,7 +333,7 @@ Partial Public Class FrmMain
         Dim currentShortcut = ResolveCurrentWorkspaceShortcut()
         ' The action is hidden, disabled and unchecked when the workspace is off or there is no
         ' valid current route.
-        If Not UseVelratoWorkspace OrElse currentShortcut Is Nothing Then
+        If Not UseSilaWorkspace OrElse currentShortcut Is Nothing Then
             BarWorkspaceShortcut.Visibility = BarItemVisibility.Never
             BarWorkspaceShortcut.Enabled = False
             BarWorkspaceShortcut.Checked = False

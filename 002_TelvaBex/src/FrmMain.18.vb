@@ -557,7 +557,7 @@ Partial Public Class FrmMain
         ' ends.
         Using BeginMainShellTransition()
             _shellDisplayState = SilaMainShellDisplayState.PreLogin
-            UseVelratoWorkspace = False
+            UseSilaWorkspace = False
             CloseWorkspaceActiveModule()
             ApplyWorkspaceRibbonChrome(False)
             RestoreWorkspaceMainTitleBar()

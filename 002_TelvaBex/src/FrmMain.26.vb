@@ -84,7 +84,7 @@ Partial Public Class FrmMain
         ApplyArchiveCenterSecurity()
     End Sub
     Friend Sub OpenCrmWorkspace(service As SilaCrmService)
-        If UseVelratoWorkspace Then
+        If UseSilaWorkspace Then
             OpenOrActivateWorkspaceModule("RibbonPageCRM", "علاقات العملاء", Function() New FrmCrmToday(service))
         Else
             Dim crmToday As New FrmCrmToday(service)
@@ -275,7 +275,7 @@ Partial Public Class FrmMain
             ApplyAuthenticatedShell(mode)
             ' With no presentation or no workspace shell there is nothing to settle. The Finally
             ' block still cancels the presentation.
-            If presentation Is Nothing OrElse Not UseVelratoWorkspace Then
+            If presentation Is Nothing OrElse Not UseSilaWorkspace Then
                 Return
             End If
             Dim sessionKey = VelratoSessionContext.Current.CacheKey

@@ -118,7 +118,7 @@ Partial Public Class FrmMain
 
     Friend Async Sub StartReligiousRuntime()
         Dim runtimeStartVersion As Integer
-        If IsDisposed OrElse Disposing OrElse _shellDisplayState = SilaShellDisplayState.None Then Exit Sub
+        If IsDisposed OrElse Disposing OrElse _shellDisplayState = SilaMainShellDisplayState.None Then Exit Sub
         ' Each start raises the version. A start that is overtaken during InitializeAsync sees a
         ' different version or runtime after the await and disposes its own runtime.
         StopReligiousRuntime()

@@ -25,7 +25,7 @@ Partial Class FrmMain
         Dim billBookType = VelratoOrderDocumentFactory.TargetBookType(
             orderBookType,
             SilaDocumentLinkKind.Bill)
-        If billBookType <= 0 OrElse Not VelratoPermissionEvaluator.CanExecuteDocument(billBookType, "Create", True) Then
+        If billBookType <= 0 OrElse Not SilaPermissionEvaluator.CanExecuteDocument(billBookType, "Create", True) Then
             Return False
         End If
 
@@ -57,7 +57,7 @@ Partial Class FrmMain
             marbleRuntimeEnabled = False
         End Try
 
-        Dim catalogAllowed = marbleRuntimeEnabled AndAlso VelratoPermissionEvaluator.CanExecuteLegacyField("BarItem", False)
+        Dim catalogAllowed = marbleRuntimeEnabled AndAlso SilaPermissionEvaluator.CanExecuteLegacyField("BarItem", False)
         Dim workerStatementAllowed = marbleRuntimeEnabled AndAlso SilaMarbleRuntime.CanViewWages()
         Dim settingsAllowed = marbleRuntimeEnabled AndAlso SilaMarbleTools.AllowSettingsManagement()
 
@@ -363,7 +363,7 @@ Partial Class FrmMain
         If Not CanUseWorkspaceRibbonItem(item) Then Return False
         ' In workspace mode the command runs through the home tab, which is ensured first.
         ' Otherwise PerformClick raises the item's ItemClick handlers.
-        If UseVelratoWorkspace Then
+        If UseSilaWorkspace Then
             EnsureWorkspaceHomeTab()
             ExecuteWorkspaceRibbonCommand(item, _workspaceHomeForm)
         Else
@@ -517,7 +517,7 @@ Partial Class FrmMain
         Dim desired = runtime IsNot Nothing AndAlso runtime.IsInitialized AndAlso
                       runtime.EffectiveSettings.PanelEnabled AndAlso
                       _shellDisplayState <> SilaMainShellDisplayState.Loading AndAlso
-                      Not UseVelratoWorkspace AndAlso ActiveMdiChild Is Nothing
+                      Not UseSilaWorkspace AndAlso ActiveMdiChild Is Nothing
         pnlClassicReligiousHost.Visible = desired
         If desired Then
             UpdateReligiousPanelWidths()
@@ -527,12 +527,12 @@ Partial Class FrmMain
     Private Sub UpdateReligiousPanelVisibility()
         UpdateClassicReligiousPanelVisibility()
         Dim runtime = _religiousRuntime
-        ' The workspace counterpart of the classic test. UseVelratoWorkspace makes the two panels
+        ' The workspace counterpart of the classic test. UseSilaWorkspace makes the two panels
         ' mutually exclusive.
         Dim desired = runtime IsNot Nothing AndAlso runtime.IsInitialized AndAlso
                       runtime.EffectiveSettings.PanelEnabled AndAlso
                       _shellDisplayState <> SilaMainShellDisplayState.Loading AndAlso
-                      UseVelratoWorkspace
+                      UseSilaWorkspace
         workspaceHome.SetReligiousPanelVisible(desired)
     End Sub
     Private Sub UpdateReligiousPanelWidths()
