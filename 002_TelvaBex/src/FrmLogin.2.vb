@@ -36,7 +36,7 @@ Partial Public Class FrmLogin
                 VelratoStartupDatabaseVersionPolicy.QueueNotice(dbVer)
                 VelratoStartupSchemaGate.Forget(migrationRequest.ConnectionString)
                 Dim diagnosticCode = "STARTUP_NEWER_DATABASE_SKIPPED_" & dbVer
-                TelvaBex.VelratoStartupCoordinator.AppendStartupLog(diagnosticCode)
+                TelvaBex.VelratoStartupCoordinator.AppendStartupLog({diagnosticCode})
                 Return New SilaItemMasterMigrationStartupResult With {
                     .Status = SilaItemMasterMigrationStartupStatus.AlreadyApplied,
                     .UserMessage = VelratoStartupDatabaseVersionPolicy.NoticeText(dbVer),

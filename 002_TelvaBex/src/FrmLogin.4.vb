@@ -159,10 +159,10 @@ Partial Public Class FrmLogin
                     Catch ex As Exception
                         Trace.TraceError(
                             "Laboratory default catalog setup failed: " & ex.ToString())
-                        Dim DiagnosticPath = VelratoStartupCoordinator.AppendStartupLog(
+                        Dim DiagnosticPath = VelratoStartupCoordinator.AppendStartupLog({
                             Date.UtcNow.ToString("O"),
                             "Stage=LaboratoryDefaultCatalog",
-                            ex.ToString())
+                            ex.ToString()})
                         Dim SetupMessage =
                             "تعذر استكمال قوالب المختبر لهذه الشركة. " &
                             "بياناتها الحالية محفوظة؛ راجع إعداد المختبر أو تواصل مع الدعم."

@@ -262,7 +262,7 @@ Partial Public Class FrmMain
             Dim previousImage = _workspaceHomeTabImage
             _workspaceHomeTabImage = If(TypeOf sourceIcon Is Image,
                                         ResizeWorkspaceTabImage(CType(sourceIcon, Image)),
-                                        ResizeWorkspaceTabIcon(TryCast(sourceIcon, Drawing.Icon)))
+                                        ResizeWorkspaceTabIcon(TryCast(sourceIcon, System.Drawing.Icon)))
             _workspaceHomeTabImageSource = sourceIcon
             tabPage.Image = _workspaceHomeTabImage
             If previousImage IsNot Nothing Then previousImage.Dispose()
@@ -574,6 +574,6 @@ Partial Public Class FrmMain
         Return moduleDefinition.Groups.
             Where(Function(group) group IsNot Nothing AndAlso group.Commands IsNot Nothing).
             SelectMany(Function(group) group.Commands).
-            FirstOrDefault(Function(command) command IsNot Nothing AndAlso String.Equals(command.SourceCommandName, sourceCommandName, StringComparison.OrdinalIgnoreCase))
+            FirstOrDefault(Function(command) command IsNot Nothing AndAlso String.Equals(WorkspaceCommandName(command), sourceCommandName, StringComparison.OrdinalIgnoreCase))
     End Function
 End Class

@@ -169,9 +169,9 @@ Partial Public Class FrmMain
         ' If the product name matches neither brand, the images and help item keep their current
         ' state.
         If String.Equals(SystemTypeName, VelratoName, StringComparison.OrdinalIgnoreCase) Then
-            PictureSideLogo.Image = BrandImage("Sila_Logo_Side", Function() My.Resources.Sila_Logo_Side, False)
-            PictureEditLogo.Image = BrandImage("Sila_BG", Function() My.Resources.Sila_BG, True)
-            PictureBoxQR.Image = BrandImage("Sila_WhatsApp_QRCode", Function() My.Resources.Sila_WhatsApp_QRCode, False)
+            PictureSideLogo.Image = BrandImage("Sila_Logo_Side", Function() My.Resources.Velrato_Logo_Side, False)
+            PictureEditLogo.Image = BrandImage("Sila_BG", Function() My.Resources.Velrato_BG, True)
+            PictureBoxQR.Image = BrandImage("Sila_WhatsApp_QRCode", Function() My.Resources.Velrato_WhatsApp_QRCode, False)
             BarHelp.Visibility = DevExpress.XtraBars.BarItemVisibility.Always
         ElseIf String.Equals(SystemTypeName, PelvatixName, StringComparison.OrdinalIgnoreCase) Then
             PictureSideLogo.Image = BrandImage("Pelvatix_logo_side", Function() My.Resources.Pelvatix_logo_side, False)

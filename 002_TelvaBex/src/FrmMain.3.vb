@@ -75,7 +75,7 @@ Partial Public Class FrmMain
         ' client height, but the cap is never below 80. Example: a height of 600 and text of 40
         ' give Min(200, Max(54, 64)) = 64.
         host.Height = Math.Min(Math.Max(80, ClientSize.Height \ 3), Math.Max(54, textHeight + 24))
-        AddHandler ok.Click, AddressOf hou
+        AddHandler ok.Click, Sub() HideClosedDocumentNotice()
         host.Controls.Add(text)
         host.Controls.Add(ok)
         Controls.Add(host)

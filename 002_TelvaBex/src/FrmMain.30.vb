@@ -144,7 +144,7 @@ Partial Public Class FrmMain
         If moduleDefinition.Groups IsNot Nothing Then
             For Each group In moduleDefinition.Groups.Where(Function(value) value IsNot Nothing AndAlso value.Commands IsNot Nothing)
                 Dim allowReportCommands = IsWorkspaceShortcutReportGroup(group.Caption)
-                For Each command In group.Commands.Where(Function(value) value IsNot Nothing)
+                For Each command As VelratoWorkspaceCommandDefinition In group.Commands.Where(Function(value) value IsNot Nothing)
                     Dim sourceCommandName = WorkspaceCommandName(command)
                     If String.IsNullOrWhiteSpace(sourceCommandName) OrElse
                        Not authorization.IsCommandAllowed(sourceCommandName, False) Then
@@ -224,7 +224,7 @@ Partial Public Class FrmMain
 
         If moduleDefinition.Groups IsNot Nothing Then
             For Each group In moduleDefinition.Groups.Where(Function(value) value IsNot Nothing AndAlso value.Commands IsNot Nothing).OrderBy(Function(value) value.DisplayOrder)
-                For Each command In group.Commands.Where(Function(value) value IsNot Nothing).OrderBy(Function(value) value.ItemOrder)
+                For Each command As VelratoWorkspaceCommandDefinition In group.Commands.Where(Function(value) value IsNot Nothing).OrderBy(Function(value) value.ItemOrder)
                     Dim commandName = WorkspaceCommandName(command)
                     ' Commands already listed in the report pass are skipped here so they do not
                     ' appear twice.

@@ -16,7 +16,7 @@ Partial Public Class FrmMain
     ''' so keep both in step when commands change.
     ''' </summary>
     Private Sub OpenFatoraModule(definition As VelratoWorkspaceModuleDefinition)
-        OpenPrimaryWorkspaceForm(definition.ResourceKey,
+        OpenPrimaryWorkspaceForm(definition.Key,
             Function()
                 Dim commands As New List(Of SilaWorkspaceRibbonCommand)()
                 AddAllowedWorkspaceCommand(commands, 2, BarFatoraShra, False)
@@ -45,7 +45,7 @@ Partial Public Class FrmMain
     ''' The stock documents workspace reuses the sales form with the stock-document profile.
     ''' </summary>
     Private Sub OpenFatoraModuleWithoutRibbonFatora(definition As VelratoWorkspaceModuleDefinition)
-        OpenPrimaryWorkspaceForm(definition.ResourceKey,
+        OpenPrimaryWorkspaceForm(definition.Key,
             Function()
                 Dim commands As New List(Of SilaWorkspaceRibbonCommand)()
 
@@ -71,7 +71,7 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub OpenInventoryModule(definition As VelratoWorkspaceModuleDefinition)
-        OpenPrimaryWorkspaceForm(definition.ResourceKey,
+        OpenPrimaryWorkspaceForm(definition.Key,
             Function()
                 Dim commands As New List(Of SilaWorkspaceRibbonCommand)()
 
@@ -95,7 +95,7 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub OpenManufacturingModule(definition As VelratoWorkspaceModuleDefinition)
-        OpenPrimaryWorkspaceForm(definition.ResourceKey,
+        OpenPrimaryWorkspaceForm(definition.Key,
             Function()
                 Dim commands As New List(Of SilaWorkspaceRibbonCommand)()
 
@@ -115,7 +115,7 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub OpenAccountingModule(definition As VelratoWorkspaceModuleDefinition)
-        OpenPrimaryWorkspaceForm(definition.ResourceKey,
+        OpenPrimaryWorkspaceForm(definition.Key,
             Function()
                 Dim [module] As New FrmWorkspaceAccounting()
                 [module].ModuleDefinition = definition
@@ -140,7 +140,7 @@ Partial Public Class FrmMain
 
     Private Sub OpenReceiptsModule(definition As VelratoWorkspaceModuleDefinition,
                                    receiptProfile As VelratoWorkspaceReceiptProfile)
-        OpenPrimaryWorkspaceForm(definition.ResourceKey,
+        OpenPrimaryWorkspaceForm(definition.Key,
             Function()
                 Dim commands As New List(Of SilaWorkspaceRibbonCommand)()
                 ' Only codes 8, 9, 12, 19 and 20 add a command from DocumentTypes. Codes 10 and
@@ -201,7 +201,7 @@ Partial Public Class FrmMain
 #Region "فورين"
 
     Private Sub OpenForeignCurrencyModule(definition As VelratoWorkspaceModuleDefinition)
-        OpenPrimaryWorkspaceForm(definition.ResourceKey,
+        OpenPrimaryWorkspaceForm(definition.Key,
             Function()
                 Dim [module] As New FrmWorkspaceForeignCurrency()
                 [module].ModuleDefinition = definition
@@ -222,7 +222,7 @@ Partial Public Class FrmMain
 #Region "الاصول والمشاريع"
 
     Private Sub OpenFixedAssetsModule(definition As VelratoWorkspaceModuleDefinition)
-        OpenPrimaryWorkspaceForm(definition.ResourceKey,
+        OpenPrimaryWorkspaceForm(definition.Key,
             Function()
                 Dim [module] As New FrmWorkspaceFixedAssets()
                 [module].ModuleDefinition = definition
@@ -233,7 +233,7 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub OpenProjectsModule(definition As VelratoWorkspaceModuleDefinition)
-        OpenPrimaryWorkspaceForm(definition.ResourceKey,
+        OpenPrimaryWorkspaceForm(definition.Key,
             Function()
                 Dim [module] As New FrmWorkspaceProjects()
                 [module].ModuleDefinition = definition
@@ -249,7 +249,7 @@ Partial Public Class FrmMain
 #Region "الفروع"
 
     Private Sub OpenBranchesModule(definition As VelratoWorkspaceModuleDefinition)
-        OpenPrimaryWorkspaceForm(definition.ResourceKey,
+        OpenPrimaryWorkspaceForm(definition.Key,
             Function()
                 Dim [module] As New FrmWorkspaceBranches()
                 [module].ModuleDefinition = definition

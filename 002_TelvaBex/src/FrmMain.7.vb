@@ -21,7 +21,7 @@ Partial Public Class FrmMain
             applicationCommandNames.Add(BarEsalHaraka.Name)
         End If
 
-        For Each command In moduleDefinition.Groups.
+        For Each command As VelratoWorkspaceCommandDefinition In moduleDefinition.Groups.
             Where(Function(group) group IsNot Nothing AndAlso group.Commands IsNot Nothing).
             SelectMany(Function(group) group.Commands).
             Where(Function(candidate) candidate IsNot Nothing)
@@ -145,7 +145,7 @@ Partial Public Class FrmMain
             End If
             For Each group In If(moduleDefinition.Groups, Enumerable.Empty(Of VelratoWorkspaceCommandGroupDefinition)()).
                 Where(Function(candidateGroup) candidateGroup IsNot Nothing AndAlso candidateGroup.Commands IsNot Nothing)
-                For Each command In If(group.Commands, Enumerable.Empty(Of VelratoWorkspaceCommandDefinition)()).
+                For Each command As VelratoWorkspaceCommandDefinition In If(group.Commands, Enumerable.Empty(Of VelratoWorkspaceCommandDefinition)()).
                     Where(Function(candidateCommand) candidateCommand IsNot Nothing)
                     Dim projectedKey = WorkspaceCatalogProjectionKey(
                         WorkspaceCatalogCommandGroupPageName(moduleDefinition, group),

@@ -52,7 +52,7 @@ Partial Public Class FrmMain
                 .SourceGroup = group.SourceGroup
             }
 
-            For Each command In group.Commands.Where(Function(candidate) candidate IsNot Nothing)
+            For Each command As VelratoWorkspaceCommandDefinition In group.Commands.Where(Function(candidate) candidate IsNot Nothing)
                 ' HashSet.Add returns False for a key already seen, so a command that Settings
                 ' already has is skipped. So is a command taken from an earlier Tools group.
                 If settingsCommands.Add(WorkspaceCatalogCommandKey(command)) Then

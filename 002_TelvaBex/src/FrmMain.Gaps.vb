@@ -35,4 +35,9 @@ Partial Public Class FrmMain
     Private Sub BarWhatsApp_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarWhatsApp.ItemClick
         OpenOrActivateWhatsAppCenter(Me)
     End Sub
+
+    ''' <summary>Opens a module's primary form in a main tab from its factory, or brings the open one forward.</summary>
+    Private Sub OpenPrimaryWorkspaceForm(moduleKey As String, factory As Func(Of Form))
+        OpenOrActivateWorkspaceModule(moduleKey, If(GetWorkspaceCatalogModule(moduleKey)?.Caption, moduleKey), factory)
+    End Sub
 End Class

@@ -123,7 +123,7 @@ SET IDENTITY_INSERT [dbo].[TblSecurity] OFF
             ChkAllowUnit = 1
         End If
         Dim ShowHideTree As Integer = If(CmbTreeType.SelectedIndex = 2, 1, 0)
-        Dim workspaceShellMode As Integer = If(VelratoMainShellModeResolver.ResolveForProduct(SystemTypeName, SilaName, Nothing) = SilaMainShellMode.Workspace, 1, 0)
+        Dim workspaceShellMode As Integer = If(VelratoMainShellModeResolver.ResolveForProduct(SystemTypeName, VelratoName, Nothing) = SilaMainShellMode.Workspace, 1, 0)
         Conn.Open()
         Dim strSqlSetting As Object = "INSERT [dbo].[TblProgSetting] ( [VerNumber], [ProgLogOut], [AllowLocalUpdate], [EndSession], [AdminNote], [StopAutoClose], [TreeType], [CodePrinter], [ChFatoraBarcode], [PrintAfterSave], [AllowUnit], [AllowStore], [AllowSlahiaDate], [AllowQaidMaly], [CodeLabelSize], [YearStartDate], [TreeJardType], [UseSilaWorkspace], [PaperType]) VALUES ( N'0', 0, 0, 0, NULL, 0, " & OBJ.ToDec(CmbTreeType.SelectedIndex, Nothing) & ", NULL, 0, " & 0.ToString(CultureInfo.InvariantCulture) & ", 0, 0, 0, " & ChkAllowUnit & ", 0, '" & Format(YearStartDate.EditValue, "yyyy-MM-dd") & "', " & ShowHideTree & ", " & workspaceShellMode & ", 0)"
         Dim CmdInsert As New SqlCommand(strSqlSetting, Conn)

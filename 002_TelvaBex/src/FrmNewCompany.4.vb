@@ -36,7 +36,7 @@ Partial Public Class FrmNewCompany
             If My.Settings.Company_db <> "" And My.Settings.Company_db <> "A_TelvaBex" And My.Settings.Company_db <> "A_PelvatixSystem" Then
                 My.Settings.Company_db = "A_TelvaBex"
                 My.Settings.Save()
-            ElseIf SystemTypeName = SilaName Then
+            ElseIf SystemTypeName = VelratoName Then
                 My.Settings.Company_db = "A_TelvaBex"
                 My.Settings.Save()
             ElseIf SystemTypeName = PelvatixName Then
@@ -430,12 +430,12 @@ COLLATE Arabic_CI_AS;
             ' The log lists SQL error numbers from the first SqlException in the inner-exception
             ' chain, or "None" when there is none.
             Dim sqlNumbers = SilaNewCompanyDatabaseCreation.CollectSqlNumbers(FindSqlException(ex))
-            VelratoStartupCoordinator.AppendStartupLog(
+            VelratoStartupCoordinator.AppendStartupLog({
                             DateTime.UtcNow.ToString("O"),
                             "Stage=NewCompanyWizard",
                             "Step=" & _creationStep,
                             "ErrorType=" & ex.GetType().FullName,
-                            "SqlNumbers=" & If(sqlNumbers.Count = 0, "None", String.Join(",", sqlNumbers)))
+                            "SqlNumbers=" & If(sqlNumbers.Count = 0, "None", String.Join(",", sqlNumbers))})
             ' Cleanup runs only when this attempt created the database and registration had not
             ' begun. Cleanup errors are captured but do not replace the original failure.
             If Not registrationStarted AndAlso Not String.IsNullOrEmpty(databaseCreated) Then

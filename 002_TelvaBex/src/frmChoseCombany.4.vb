@@ -268,7 +268,7 @@ Partial Public Class FrmChoseCombany
         CancelResidentAutomaticSelection()
         _cloudOpening = True
         GridControl1.Enabled = False
-        Dim branchSession As SqlConnectISP = Nothing
+        Dim branchSession As SqlClient.SqlConnection = Nothing
         ' The version is captured before any await so that a change of activation context during
         ' the calls below can be detected.
         Dim version = SilaCloudRuntime.ActivationContextVersion
