@@ -376,7 +376,7 @@ Partial Public Class FrmMain
         Dim candidateDocumentTypes = If(documentTypes, Enumerable.Empty(Of Integer)()).Where(Function(value) value > 0).Distinct().ToArray()
         Dim binder As New VelratoWorkspaceShortcutRibbonBinder(
             ribbon,
-            Function() CollectWorkspaceShortcutCandidatesAsync(candidateModule, candidateDocumentTypes),
+            Function() BuildWorkspaceShortcutCandidatesAsync(candidateModule, candidateDocumentTypes),
             AddressOf SetWorkspaceShortcutCandidatePinned)
 
         _workspaceShortcutBinders(ownerForm) = binder

@@ -389,7 +389,7 @@ Partial Public Class FrmMain
                                         CLng(TelvaBexModule.OBJ.ToDec(TelvaBexModule.User)), False, True, _
                                         Function() Not Me.IsDisposed AndAlso String.Equals(VelratoSessionContext.Current.CacheKey, startupSessionKey, StringComparison.Ordinal))
                                 End If
-                                AutoDepreciationFixedAsset()
+                                RunFixedAssetAutoDepreciationCheckOnce()
                             End Sub))
                     End Sub, TaskScheduler.FromCurrentSynchronizationContext())
             End Sub))

@@ -40,4 +40,16 @@ Partial Public Class FrmMain
     Private Sub OpenPrimaryWorkspaceForm(moduleKey As String, factory As Func(Of Form))
         OpenOrActivateWorkspaceModule(moduleKey, If(GetWorkspaceCatalogModule(moduleKey)?.Caption, moduleKey), factory)
     End Sub
+
+    ''' <summary>Brings the open WhatsApp center forward, or opens one; a draft, when given, is put into it.</summary>
+    Friend Shared Sub OpenOrActivateWhatsAppCenter(owner As IWin32Window, draft As SilaWhatsAppCenterDocumentDraft)
+        Dim center = Application.OpenForms.OfType(Of FrmWhatsAppCenter)().FirstOrDefault()
+        If center Is Nothing Then
+            center = New FrmWhatsAppCenter()
+            center.Show(owner)
+        Else
+            center.Activate()
+        End If
+        If draft IsNot Nothing Then center.ApplyIndividualDraft(draft)
+    End Sub
 End Class
