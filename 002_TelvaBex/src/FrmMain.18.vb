@@ -334,7 +334,7 @@ Partial Public Class FrmMain
             End If
 
             menu.Items.Add("إغلاق كل الشاشات", Nothing,
-               Sub(sender1 As Object, e1 As EventArgs) CloseAppTab())
+               Sub(sender1 As Object, e1 As EventArgs) CloseOpenTabs(Nothing))
 
             AddHandler menu.Closed,
                Sub(s As Object, args As ToolStripDropDownClosedEventArgs)

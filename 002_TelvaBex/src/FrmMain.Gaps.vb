@@ -52,4 +52,9 @@ Partial Public Class FrmMain
         End If
         If draft IsNot Nothing Then center.ApplyIndividualDraft(draft)
     End Sub
+
+    ''' <summary>True when a saved shortcut is the one for the current route (same key, as the save and remove paths compare them).</summary>
+    Private Shared Function IsCurrentWorkspaceShortcut(currentShortcut As SilaWorkspaceShortcutDefinition, shortcut As SilaWorkspaceShortcutDefinition) As Boolean
+        Return shortcut IsNot Nothing AndAlso String.Equals(shortcut.Key, currentShortcut.Key, StringComparison.Ordinal)
+    End Function
 End Class
