@@ -406,7 +406,7 @@ Public Class FrmBackup
                 portableFolder.Enabled = True
                 portableStatus.Text = "تم حفظ النسخة على الجهاز."
             End Using
-        Catch ex As Threading.OperationCanceledException
+        Catch ex As OperationCanceledException
             ' The request is not forgotten on cancel, so the next click resumes the same package
             ' instead of requesting a new one.
             If Not IsDisposed Then portableStatus.Text = "توقف التنزيل؛ يمكنك استئنافه من الطلب نفسه."

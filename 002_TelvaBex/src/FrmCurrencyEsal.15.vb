@@ -197,23 +197,23 @@ Partial Public Class FrmCurrencyEsal
 
         _chargeTab = New XtraTabControl() With {
             .Name = "TabCurrencyEsal", .RightToLeft = RightToLeft.Yes,
-            .Font = New Drawing.Font("Segoe UI", 9)}
+            .Font = New System.Drawing.Font("Segoe UI", 9)}
         _pageEsal = New XtraTabPage() With {
             .Name = "PageEsal", .Text = "الإذن", .RightToLeft = RightToLeft.Yes}
         _pageCharges = New XtraTabPage() With {
             .Name = "PageCharges", .Text = "العمولات والمصاريف", .RightToLeft = RightToLeft.Yes}
         For Each p As XtraTabPage In {_pageEsal, _pageCharges}
-            p.Appearance.Header.Font = New Drawing.Font("Segoe UI", 9)
+            p.Appearance.Header.Font = New System.Drawing.Font("Segoe UI", 9)
             p.Appearance.Header.Options.UseFont = True
-            p.ImageOptions.SvgImageSize = New Drawing.Size(18, 18)
+            p.ImageOptions.SvgImageSize = New System.Drawing.Size(18, 18)
         Next
         _pageEsal.ImageOptions.SvgImage = CType(TabImageList.GetObject("BtnPrint.ImageOptions.SvgImage"), DevExpress.Utils.Svg.SvgImage)
         _pageCharges.ImageOptions.SvgImage = CType(VisualResourses.GetObject("expensesPage"), DevExpress.Utils.Svg.SvgImage)
         _chargeTab.TabPages.Add(_pageEsal)
         _chargeTab.TabPages.Add(_pageCharges)
 
-        _chargeTab.Location = New Drawing.Point(0, contentTop)
-        _chargeTab.Size = New Drawing.Size(w, contentBottom - contentTop)
+        _chargeTab.Location = New System.Drawing.Point(0, contentTop)
+        _chargeTab.Size = New System.Drawing.Size(w, contentBottom - contentTop)
         _chargeTab.TabIndex = 1
         Me.Controls.Add(_chargeTab)
         _chargeTab.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
@@ -226,7 +226,7 @@ Partial Public Class FrmCurrencyEsal
             ' form, so Y is shifted by it. For example, a control at Y=150 with contentTop=100
             ' lands at Y=50 on the page.
             _pageEsal.Controls.Add(c)
-            c.Location = New Drawing.Point(lp.X, lp.Y - contentTop)
+            c.Location = New System.Drawing.Point(lp.X, lp.Y - contentTop)
         Next
 
         _chargeTab.SelectedTabPage = _pageEsal
@@ -234,7 +234,7 @@ Partial Public Class FrmCurrencyEsal
         _chargeSummaryLabel = New LabelControl() With {
             .Name = "LblChargeSummary", .Dock = DockStyle.Bottom, .Height = 18,
             .Visible = False, .TabStop = False}
-        _chargeSummaryLabel.Font = New Drawing.Font("Segoe UI", 9, Drawing.FontStyle.Bold)
+        _chargeSummaryLabel.Font = New System.Drawing.Font("Segoe UI", 9, System.Drawing.FontStyle.Bold)
         _chargeSummaryLabel.Appearance.Options.UseFont = True
         AddHandler _chargeSummaryLabel.Click, Sub() ChargesOpenGrid()
         _pageEsal.Controls.Add(_chargeSummaryLabel)

@@ -210,7 +210,7 @@ Partial Public Class FrmFinalReport
         End If
 
         Dim Heading As TextBrick = e.Graph.DrawString(HeaderString, Color.Black, New RectangleF(10, 10, 1000, 150), BorderSide.None)
-        Heading.Font = New Drawing.Font("Segoe UI", 16, FontStyle.Bold)
+        Heading.Font = New System.Drawing.Font("Segoe UI", 16, FontStyle.Bold)
         Heading.StringFormat = New BrickStringFormat(StringAlignment.Center)
     End Sub
 
