@@ -7,6 +7,7 @@ Imports System.Text.Json
 Imports System.Net.Http
 Imports Newtonsoft.Json
 Imports DevExpress.XtraEditors.Controls
+Imports DevExpress.XtraEditors
 
 Partial Public Class FrmEsal
     Inherits DevExpress.XtraEditors.XtraForm

@@ -1,4 +1,5 @@
 Imports System.Data.SqlClient
+Imports DevExpress.XtraEditors
 Partial Public Class FrmItem
     Inherits DevExpress.XtraEditors.XtraForm
 

@@ -124,6 +124,7 @@
 #Disable Warning BC42016 ' تعارض النوع "Object" غير قابل للتحويل إلى النوع "Integer".
 #Disable Warning BC42016 ' تعارض النوع "Object" غير قابل للتحويل إلى النوع "Double".
 #Disable Warning BC42016 ' تعارض النوع "Object" غير قابل للتحويل إلى النوع "Double".
+Imports DevExpress.XtraEditors
 Partial Public Class FrmItem
     Inherits DevExpress.XtraEditors.XtraForm
 

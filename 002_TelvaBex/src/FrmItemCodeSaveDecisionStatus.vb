@@ -4,7 +4,7 @@
 Public Enum FrmItemCodeSaveDecisionStatus
     Invalid
     Automatic
-    Manual
-    Existing
+    ManualForNew
+    ProtectExisting
     ManualNotAllowed
 End Enum
