@@ -621,7 +621,7 @@ Partial Public Class FrmParty
         Try
             ' Rebinds after the archive closes so the attachment list and count reflect its
             ' changes.
-            VelratoArchiveLauncher.Open(Me, 55555555L, _selectedId, PartyName.Text.Trim(), "party", False, Nothing) : Attachments.Bind(55555555L, _selectedId, PartyName.Text.Trim(), "party")
+            SilaArchiveLauncher.Open(Me, 55555555L, _selectedId, PartyName.Text.Trim(), "party", False, Nothing) : Attachments.Bind(55555555L, _selectedId, PartyName.Text.Trim(), "party")
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmParty.ArchiveClick", Me, ex.Message, MessageBoxIcon.Warning, "")
