@@ -1,0 +1,121 @@
+''' <summary>
+''' Status, count and state helpers the other pieces of the count memo call: the status line, the
+''' footer totals over the loaded rows, and which commands are open for the memo's state.
+''' </summary>
+Partial Public Class FrmItemJardMemo
+
+    Private Sub SetStatus(text As String)
+        StatusLabel.Text = If(text, "")
+    End Sub
+
+    ''' <summary>Nothing as the status text leaves the status line as it is.</summary>
+    Private Sub SetBusy(busy As Boolean)
+        SetBusy(busy, Nothing)
+    End Sub
+
+    ''' <summary>The first line of the innermost message, for the one-line status.</summary>
+    Friend Shared Function ShortReason(ex As Exception) As String
+        If ex Is Nothing Then Return ""
+        Dim inner As Exception = ex
+        While inner.InnerException IsNot Nothing
+            inner = inner.InnerException
+        End While
+        Dim text As String = If(inner.Message, "").Trim()
+        Dim cut As Integer = text.IndexOfAny({ControlChars.Cr, ControlChars.Lf})
+        Return If(cut >= 0, text.Substring(0, cut).Trim(), text)
+    End Function
+
+    ''' <summary>
+    ''' Arabic counted noun for items: one, two, three to ten, eleven and up. Accusative gives the
+    ''' object form (صنفًا واحدًا، صنفين).
+    ''' </summary>
+    Friend Shared Function ItemsCountText(count As Long, accusative As Boolean) As String
+        Select Case count
+            Case 1 : Return If(accusative, "صنفًا واحدًا", "صنف واحد")
+            Case 2 : Return If(accusative, "صنفين", "صنفان")
+            Case 3 To 10 : Return count.ToString(Globalization.CultureInfo.CurrentCulture) & " أصناف"
+            Case Else : Return count.ToString(Globalization.CultureInfo.CurrentCulture) & " صنفًا"
+        End Select
+    End Function
+
+    Private Shared Function QuantitiesCountText(count As Long) As String
+        Select Case count
+            Case 1 : Return "كمية واحدة"
+            Case 2 : Return "كميتان"
+            Case 3 To 10 : Return count.ToString(Globalization.CultureInfo.CurrentCulture) & " كميات"
+            Case Else : Return count.ToString(Globalization.CultureInfo.CurrentCulture) & " كمية"
+        End Select
+    End Function
+
+    ''' <summary>"n من total" when the position is known, else "".</summary>
+    Friend Shared Function PositionSentence(positionNo As Long, positionTotal As Long) As String
+        If positionNo <= 0 OrElse positionTotal <= 0 Then Return ""
+        Return positionNo.ToString(Globalization.CultureInfo.CurrentCulture) & " من " & positionTotal.ToString(Globalization.CultureInfo.CurrentCulture)
+    End Function
+
+    ''' <summary>Cost and value columns and editors follow the amount permission.</summary>
+    Private Sub ApplyMoneyVisibility()
+        G_ItemCost.Visible = _canViewAmounts
+        colDiffValue.Visible = _canViewAmounts
+        ItemCost.Visible = _canViewAmounts
+        LblItemCost.Visible = _canViewAmounts
+        ShortageLabel.Visible = _canViewAmounts
+        SurplusLabel.Visible = _canViewAmounts
+        NetLabel.Visible = _canViewAmounts
+    End Sub
+
+    ''' <summary>
+    ''' Footer over the loaded rows: counted rows (JardDone = 1) against all rows, and the shortage,
+    ''' surplus and net of DiffValue.
+    ''' </summary>
+    Private Sub RefreshCountsAndFooter()
+        Dim total As Integer = 0, counted As Integer = 0
+        Dim shortage As Decimal = 0D, surplus As Decimal = 0D
+        If _rows IsNot Nothing Then
+            For Each row As DataRow In _rows.Rows
+                If row.RowState = DataRowState.Deleted Then Continue For
+                total += 1
+                If Dec(row, "JardDone") = 1 Then counted += 1
+                Dim diff As Decimal = Dec(row, "DiffValue")
+                If diff < 0 Then shortage += -diff Else surplus += diff
+            Next
+        End If
+        CountProgress.Properties.Maximum = Math.Max(total, 1)
+        CountProgress.Position = counted
+        ProgressLabel.Text = "المعدود " & counted.ToString("N0") & " من " & total.ToString("N0")
+        ShortageLabel.Text = "العجز: " & shortage.ToString("N3")
+        SurplusLabel.Text = "الزيادة: " & surplus.ToString("N3")
+        NetLabel.Text = "الصافي: " & (surplus - shortage).ToString("N3")
+    End Sub
+
+    ''' <summary>
+    ''' Counts are editable only on a saved draft that is not deleted; the header shows the memo's
+    ''' status and date.
+    ''' </summary>
+    Private Sub UpdateFormState()
+        Dim isDraft As Boolean = String.Equals(CurrentSessionStatus, "Draft", StringComparison.OrdinalIgnoreCase)
+        _canEditCounts = Not _noBook AndAlso Not CurrentSessionDeleted AndAlso isDraft AndAlso OBJ.ToDec(SessionID.Text, Nothing) <> 0
+        SessionStatusName.Text = If(CurrentSessionDeleted, "محذوفة", If(isDraft, "مسودة", If(String.Equals(CurrentSessionStatus, "Approved", StringComparison.OrdinalIgnoreCase), "معتمدة", If(String.Equals(CurrentSessionStatus, "Cancelled", StringComparison.OrdinalIgnoreCase), "ملغاة", CurrentSessionStatus))))
+        SessionDate.Text = CurrentSessionDateText
+        UpdateCommandState()
+    End Sub
+
+    ''' <summary>Nothing runs while busy; count commands need an editable draft.</summary>
+    Private Sub UpdateCommandState()
+        Dim idle As Boolean = Not _busy
+        Dim hasSession As Boolean = OBJ.ToDec(SessionID.Text, Nothing) <> 0
+        Dim edit As Boolean = idle AndAlso _canEditCounts
+        For Each button As Control In {BtnSaveLine, BtnDeleteLine, BtnPasteExcel, BtnAutoFill, BtnAutoNegative, BtnAutoUncounted, BtnAutoZero, BtnApprove, BtnCancelSession}
+            button.Enabled = edit
+        Next
+        BtnNew.Enabled = idle AndAlso Not _noBook
+        BtnCreateBook.Enabled = idle AndAlso _canCreateBook
+        BtnOpenSession.Enabled = idle
+        BtnSearchSession.Enabled = idle
+        BtnRefreshDiff.Enabled = idle AndAlso hasSession
+        BtnPrint.Enabled = idle AndAlso hasSession
+        BtnRestoreSession.Enabled = idle AndAlso CurrentSessionDeleted
+        PhysicalKmia.Properties.ReadOnly = Not edit
+    End Sub
+
+End Class
