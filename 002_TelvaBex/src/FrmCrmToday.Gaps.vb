@@ -1,0 +1,14 @@
+''' <summary>The failure path the background loaders of FrmCrmToday call on the UI thread.</summary>
+Partial Public Class FrmCrmToday
+
+    ''' <summary>
+    ''' Puts the message in the status bar, shows the error dialog, then offers to run the loader
+    ''' again.
+    ''' </summary>
+    Private Sub CommandFailed(ByVal ex As Exception, ByVal message As String, ByVal retry As System.Action)
+        StatusLabel.Text = message
+        FrmVelratoErrorDetails.ShowFailureWithSeverity(message, ex, NameOf(FrmCrmToday), Me, ex.Message, System.Windows.Forms.MessageBoxIcon.Error, "")
+        If retry IsNot Nothing AndAlso DevExpress.XtraEditors.XtraMessageBox.Show(Me, "هل تريد إعادة المحاولة؟", message, MessageBoxButtons.RetryCancel, MessageBoxIcon.Question) = DialogResult.Retry Then retry()
+    End Sub
+
+End Class
