@@ -100,10 +100,10 @@ Partial Public Class FrmCurrencyEsal
 
         journalLinesProvider =
             Function(debitTreeText As String, creditTreeText As String) As List(Of String)
-                Return {"الحساب المدين: [ " & debitTreeText & " ] " &
+                Return New List(Of String) From {"الحساب المدين: [ " & debitTreeText & " ] " &
                         " - الحساب الدائن: [ " & creditTreeText & " ] " &
                         " - القيمة: [ " & OBJ.ToDec(CurrEsalAlQema_da.Text, "0.000") & " ] " &
-                        " - البيان: [ " & EsalNote.Text.Trim & " ]   "}.ToList
+                        " - البيان: [ " & EsalNote.Text.Trim & " ]   "}
             End Function
 
         ' Built now from the account names and handed to CompleteFastSave for the history entry.

@@ -122,7 +122,7 @@ Partial Public Class FrmLabResult
             LoadServiceLab()
             XtraMessageBox.Show(Me, "تم حفظ النتيجة دون تغيير حالة إنجاز الخدمة", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
         Catch ex As Exception
-            FrmVelratoErrorDetails.ShowFailure("FrmLabResult.SaveServiceLab", Me, ex)
+            FrmVelratoErrorDetails.ShowFailure(ex.Message, ex, "FrmLabResult.SaveServiceLab", Me)
         End Try
     End Sub
 
