@@ -125,7 +125,7 @@ Partial Public Class FrmFiscalYearClosingWizard
         If IsDisposed OrElse _analysis Is Nothing Then Exit Function
 
         ' لا تنفيذ قبل اختيار أسلوب إثبات الأرصدة الافتتاحية.
-        If CurrentOpeningMode() = VelratoFiscalYearClosingOpeningMode.NotSet Then
+        If CurrentOpeningMode() = SilaFiscalYearOpeningMode.Unspecified Then
             XtraMessageBox.Show("اختر أسلوب إثبات الأرصدة الافتتاحية من مجموعة «أرصدة أول المدة» قبل التنفيذ.",
                                 "أسلوب إثبات الأرصدة الافتتاحية", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             SelectOpeningJournalInventory.Focus()

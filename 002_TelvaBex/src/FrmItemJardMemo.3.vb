@@ -173,7 +173,7 @@ Partial Public Class FrmItemJardMemo
             ' BeginInvoke lets the warning appear after the current load step finishes instead of
             ' blocking it. If the call fails, for example because the window handle does not exist
             ' yet, the notice is dropped and loading carries on.
-            BeginInvoke(Sub() SilaActionForm.Warn("أنت تعمل في دفتر مذكرة جرد لفرع آخر (" & VelratoBranchScope.BookBranchLabel(sheetBranchId) & ")."))
+            BeginInvoke(Sub() SilaActionForm.Warn("أنت تعمل في دفتر مذكرة جرد لفرع آخر (" & VelratoBranchScope.BookBranchLabel(sheetBranchId, Nothing) & ")."))
         Catch
         End Try
     End Sub

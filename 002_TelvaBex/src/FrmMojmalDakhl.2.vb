@@ -161,7 +161,7 @@ Partial Public Class FrmMojmalDakhl
             ' presenter is created. The grid hook also gets a function that returns the current
             ' connection string.
             Dim formattingConnString As String = OBJ.SQLconn.ConnectionString
-            Dim profitFooterNumbers As VelratoNumberFormat =
+            Dim profitFooterNumbers As VelratoNumberFormat.Snapshot =
                 VelratoNumberFormat.Capture(formattingConnString)
             _reportFooterPresenter.ConfigureCapturedNumbers(
                 profitFooterNumbers,
