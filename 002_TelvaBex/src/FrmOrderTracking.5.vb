@@ -90,7 +90,7 @@ Partial Public Class FrmOrderTracking
 
         ' سجل حركة المستند
         If VelratoDocumentHistory.CanView() Then
-            Dim historyItem As New DXMenuItem("سجل حركة المستند", Sub(sender2, e2) VelratoDocumentHistory.ShowHistory(sheetId, fatoraId, Me))
+            Dim historyItem As New DXMenuItem("سجل حركة المستند", Sub(sender2, e2) VelratoDocumentHistory.Open(Me, sheetId, fatoraId, "", SilaDocumentHistoryStamps.Invoice))
             historyItem.SvgImage = MenuSvg("DocumentHistorySvg")
             historyItem.BeginGroup = firstSeparator
             e.Menu.Items.Add(historyItem)
