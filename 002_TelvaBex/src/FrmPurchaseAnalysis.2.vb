@@ -273,7 +273,7 @@ Partial Public Class FrmPurchaseAnalysis
             ' The connection string is resolved on the UI thread, so the background task never
             ' reads form state.
             Dim resolvedConnection = Cs()
-            Dim categories = Await Task.Run(Function() VelratoPurchaseAnalysisService.LoadCategories(resolvedConnection))
+            Dim categories = Await Task.Run(Function() VelratoPurchaseAnalysisService.Categories(resolvedConnection))
             ' The form can be closed while categories load in the background, so nothing here may
             ' touch its controls once it is disposed.
             If IsDisposed Then Return
