@@ -236,7 +236,7 @@ Partial Public Class FrmCurrencyEsal
             .Visible = False, .TabStop = False}
         _chargeSummaryLabel.Font = New System.Drawing.Font("Segoe UI", 9, System.Drawing.FontStyle.Bold)
         _chargeSummaryLabel.Appearance.Options.UseFont = True
-        AddHandler _chargeSummaryLabel.Click, Sub() ChargesOpenGrid()
+        AddHandler _chargeSummaryLabel.Click, Sub() SelectChargeTab()
         _pageEsal.Controls.Add(_chargeSummaryLabel)
 
         _chargeGrid = New SilaCurrencyChargeGridUi() With {.Name = "ChargeGrid", .Dock = DockStyle.Fill, .TabIndex = 0}

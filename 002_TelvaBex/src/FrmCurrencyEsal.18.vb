@@ -8,7 +8,7 @@ Partial Public Class FrmCurrencyEsal
     Private Async Sub ApproveThenPrint()
         Try
             ' A False result skips printing.
-            If Not Await SilaReceiptLifecycle.ApproveBeforePrintAsync(Me, Function() QaidCostCenterID(), Function() QaidTreeCostID, Function() IsDebitPositive) Then Return
+            If Not Await SilaReceiptLifecycle.ApproveBeforePrintAsync(Me, Function() CurrentEsalID(), Function() CurrentDocumentWait(), Function() IsSavePending()) Then Return
             PrintAfterShortcut()
         Catch ex As Exception
             FrmVelratoErrorDetails.ShowFailure("تعذر اعتماد الإذن وطباعته.", ex, "FrmCurrencyEsal.ApproveThenPrint", Me, "", "")

@@ -532,7 +532,7 @@ Partial Public Class FrmDoctorCard
 
         Dim Result As New Bitmap(16, 16)
         Using g As Graphics = Graphics.FromImage(Result)
-            g.Clear(Color.Transparent)
+            g.Clear(System.Drawing.Color.Transparent)
             g.InterpolationMode = InterpolationMode.HighQualityBicubic
             g.DrawImage(SourceImage, New Rectangle(0, 0, 16, 16))
         End Using

@@ -57,7 +57,7 @@ Partial Public Class FrmEsal
     Private Async Sub ApproveThenPrint()
         Try
             ' Printing runs only when approval returns True.
-            If Not Await SilaReceiptLifecycle.ApproveBeforePrintAsync(Me, Function() CLng(OBJ.ToDec(EsalID.Text)), Function() UserNo, Function() IsNewEsal) Then
+            If Not Await SilaReceiptLifecycle.ApproveBeforePrintAsync(Me, Function() CLng(OBJ.ToDec(EsalID.Text)), Function() UserNo, Function() FastSaveGate.Pending) Then
                 Return
             End If
             PrintAfterShortcut()

@@ -140,7 +140,7 @@ Partial Public Class FrmFixedAssetCard
             ' On the asset account only, the Up button or the third button (index 2) creates a new
             ' account. Any other button opens the picker. Buttons(2) needs at least three buttons
             ' on this editor.
-            If e.Button.Kind = Controls.ButtonPredefines.Up OrElse ReferenceEquals(e.Button, AssetTreeName.Properties.Buttons(2)) Then
+            If e.Button.Kind = DevExpress.XtraEditors.Controls.ButtonPredefines.Up OrElse ReferenceEquals(e.Button, AssetTreeName.Properties.Buttons(2)) Then
                 CreateAssetAccount()
             Else
                 PickAccount(nameEdit)
@@ -251,7 +251,7 @@ Partial Public Class FrmFixedAssetCard
         If (e.KeyCode = Keys.Enter AndAlso nameEdit.Text.Trim = "") OrElse e.KeyCode = Keys.Up OrElse e.KeyCode = Keys.Down Then
             PickAccount(nameEdit)
             e.Handled = True
-        ElseIf (e.KeyCode = Keys.Back OrElse e.KeyCode = Keys.Delete) AndAlso nameEdit.Properties.TextEditStyle <> Controls.TextEditStyles.Standard Then
+        ElseIf (e.KeyCode = Keys.Back OrElse e.KeyCode = Keys.Delete) AndAlso nameEdit.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             If idEdit Is AssetTreeID Then _assetTreePrefilledFromTree = False
             ClearAccountEditor(idEdit, nameEdit)
             e.Handled = True

@@ -567,7 +567,7 @@ Private Sub SaveCase(ByVal followUp As AfterSave)
         Dim posted As String = ""
         Dim settings As LabExternalRequestService.Settings = LabExternalRequestService.ReadSettings(ConnectionString)
         ' The journal is posted only when the settings enable it and a price source is configured.
-        If settings.PostJournal AndAlso settings.PriceSource <> LabExternalRequestService.PriceSource.None Then
+        If settings.PostJournal AndAlso settings.PriceSource <> 0 Then
             ' Post only when the current user may post external lab journals.
             If CurrentUser = 0 OrElse SilaPermissionEvaluator.CanExecute("hospital.lab.external-post", False) Then
                 Dim journal As Long = LabExternalJournalPoster.Post(ConnectionString, pendingSavedId, CurrentUser)

@@ -18,7 +18,7 @@ Partial Public Class FrmLabRequestEditor
         ' against each entry's TestNo.
         If entrySet Is Nothing OrElse Not e.Column Is GColTestOrder OrElse e.Value Is Nothing OrElse IsDBNull(e.Value) Then Return
         Dim letter As Integer = Convert.ToInt32(e.Value, Globalization.CultureInfo.InvariantCulture)
-        Dim entry As LabRequestTestEntry = entrySet.Tests.FirstOrDefault(Function(t) t.TestNo = letter)
+        Dim entry As LabRequestTestEntry = entrySet.Tests.FirstOrDefault(Function(t) t.TestOrder = letter)
         If entry Is Nothing Then Return
         Dim choice As ServiceChoice = Choices().FirstOrDefault(Function(c) c.Context.MedicalServiceID = entry.Context.MedicalServiceID)
         ' An entry still being edited shows the under-process caption whatever its stored status,

@@ -13,7 +13,7 @@ Partial Public Class FrmLabRequestEditor
         ' If two tests share a name, the first match wins.
         If view Is GroupedView AndAlso handle >= 0 Then
             Dim name = GroupedTestOf(handle)
-            Return If(name Is Nothing, Nothing, Choices().FirstOrDefault(Function(item) item.DisplayName = name))
+            Return If(name Is Nothing, Nothing, Choices().FirstOrDefault(Function(item) item.DisplayName = name.TestName))
         End If
         Return TryCast(view.GetRow(handle), ServiceChoice)
     End Function
