@@ -61,7 +61,7 @@ Partial Public Class FrmArchiveCenter
         InitializeComponent()
         AddHandler VelratoDocumentClassificationRuntime.AccessInvalidated, AddressOf ClassificationAccessInvalidated
         FileGrid.DataSource = rows
-        AddHandler searchDelay.Tick, AddressOf Search
+        AddHandler searchDelay.Tick, AddressOf RestartSearch
         ' Thumbnails load as tiles are drawn, so only drawn items request one. TryCast passes
         ' Nothing when the handle's row is not a SilaArchiveCenterRow.
         AddHandler Tiles.CustomDrawItem, Sub(sender, e) LoadThumbnail(TryCast(Tiles.GetRow(e.RowHandle), SilaArchiveCenterRow))
@@ -108,7 +108,7 @@ Partial Public Class FrmArchiveCenter
     End Sub
 
     Private Sub SearchChanged(sender As Object, e As EventArgs) Handles SearchBox.EditValueChanged
-        ' Stopping before starting restarts the 400 ms countdown, so Search runs only after typing
+        ' Stopping before starting restarts the 400 ms countdown, so RestartSearch runs only after typing
         ' pauses for 400 ms, not on every keystroke.
         searchDelay.Stop()
         searchDelay.Start()

@@ -252,8 +252,8 @@ Partial Public Class FrmArchiveRecord
         ' Thumbnails load on demand as each tile is drawn; TryCast gives Nothing for a handle
         ' without a row.
         AddHandler Tiles.CustomDrawItem, Sub(sender As Object, e As WinExplorerViewCustomDrawItemEventArgs) LoadThumbnail(TryCast(Tiles.GetRow(e.RowHandle), SilaArchiveRecordRow))
-        AddHandler Tiles.FocusedRowChanged, AddressOf SelectFocusedTile
-        AddHandler FileView.FocusedRowChanged, AddressOf SelectFocusedFileRow
+        AddHandler Tiles.FocusedRowChanged, AddressOf TileFocused
+        AddHandler FileView.FocusedRowChanged, AddressOf TileFocused
         AddHandler FilesGrid.DoubleClick, AddressOf OpenFocusedFile
         AddHandler FilesGrid.MouseDown, AddressOf GridMouseDown
         AddHandler FilesGrid.MouseMove, AddressOf GridMouseMove
