@@ -366,7 +366,7 @@ Partial Public Class FrmCrmDeals
         cardMenu.Items.Add("فتح الفرصة", Nothing, AddressOf OpenDealButton_Click)
         cardMenu.Items.Add("متابعة جديدة", Nothing, AddressOf FollowButton_Click)
         cardMenu.Items.Add("ملف العميل", Nothing, Sub() OpenCustomerFile())
-        cardMenu.Items.Add("عرض سعر", Nothing, Sub() OpenQuote())
+        cardMenu.Items.Add("عرض سعر", Nothing, Sub() RunNewQuotation())
 
         ' Only open deals offer a move. Archived stages and the current stage are left out of the
         ' list.

@@ -40,15 +40,15 @@ Partial Public Class FrmCrmEditor : Inherits DevExpress.XtraEditors.XtraForm
         initialDeal = dealId
         initialCase = caseId
         ' The field grids are laid out again whenever their panels are resized.
-        AddHandler Me.FieldsPanel.SizeChanged, Sub() Fit()
-        AddHandler Me.AdvancedPanel.SizeChanged, Sub() FitAdvanced()
+        AddHandler Me.FieldsPanel.SizeChanged, Sub() ArrangeFieldsPhone()
+        AddHandler Me.AdvancedPanel.SizeChanged, Sub() ArrangeFieldsAdvanced()
         ' A new record opens shorter (600 px high) than an existing one (780 px).
         Me.Size = New Drawing.Size(1120, If(id = 0, 600, 780))
         Me.Text = WindowTitle()
         HeaderLabel.Text = Caption(kind)
         ConfigureRail()
         ' Building the fields waits until the form is first shown.
-        AddHandler Shown, Sub() BuildUi()
+        AddHandler Shown, Sub() LoadDataAsync()
         VelratoCrmUi.Attach(Me, Nothing)
     End Sub
 

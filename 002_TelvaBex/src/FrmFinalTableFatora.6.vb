@@ -77,6 +77,7 @@ Partial Friend NotInheritable Class fer
 End Class
 
 Partial Friend NotInheritable Class fes
+    Private atws As CompanySettlementRead
     Friend Function atwt() As Boolean
         Return SilaScopedAccountBalance.IsCurrentRequest(atws.Context)
     End Function

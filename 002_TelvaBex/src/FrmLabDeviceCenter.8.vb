@@ -114,7 +114,7 @@ Partial Public Class FrmLabDeviceCenter
         ShowLoading(CodeView, CodeGrid)
         Try
             Dim result = Await System.Threading.Tasks.Task.Run(
-                Function() FetchCodeData(connectionStringSnapshot, instrumentIDSnapshot, clinicSnapshot, currentUserSnapshot, familySnapshot))
+                Function() ReadCodeData(connectionStringSnapshot, currentUserSnapshot, clinicSnapshot, instrumentIDSnapshot, familySnapshot))
             ' A superseded request also leaves the loading panel alone, because the newer request
             ' now owns it.
             If Not IsLive() OrElse requestId <> codesVersion Then Return
