@@ -259,7 +259,7 @@ Partial Public Class FrmFatora
             ' Immutable at this request boundary: the posting works on a snapshot
             ' of the field values, not on the caller's collection.
             postingRequest.PurchaseItemFields =
-                If(purchaseItemFields Is Nothing, Nothing, PrivaFen.MainLibalary.EvnolorLibalary.SnapshotFieldValues(purchaseItemFields))
+                If(purchaseItemFields Is Nothing, Nothing, PrivaFen.MainLibalary.OsamaLibalary.SnapshotFieldValues(purchaseItemFields))
             postingRequest.PurchaseItemDiscountPercent = CDec(OBJ.ToDec(CurrAlkhasmNisba.Tag))
             _integratedSaveStage = "native_save_owner"
             ' Read the connection string on the UI thread so the worker does not touch form state.

@@ -471,7 +471,7 @@ Partial Public Class SilaDataAccess
     ''' A separate library instance is used per call, and its connection is disposed whether or not
     ''' the lookup succeeds.
     ''' </summary>
-    Public Overloads Function GetMaxID(SaveCulter As CultureInfo, SaveUiCulture As CultureInfo, ConnectionString As String, TableName As String, IDColumnString As String, ColumnString As String) As Double
+    Public Function GetMaxID(SaveCulter As CultureInfo, SaveUiCulture As CultureInfo, ConnectionString As String, TableName As String, IDColumnString As String, ColumnString As String) As Double
         Dim result As Double = 0
         Dim sg1 As New EvnolorLibalary
         Dim currentCulture = System.Threading.Thread.CurrentThread.CurrentCulture
