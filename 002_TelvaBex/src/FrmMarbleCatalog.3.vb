@@ -189,7 +189,7 @@ Partial Public Class FrmMarbleCatalog
             ' Technicians are keyed by TechnicianTreeID. The first rate seen for an ID supplies
             ' the name, and later rates with the same ID do not add a duplicate lookup row.
             Dim seen As New HashSet(Of Long)
-            For Each rate In _catalog.TechnicianRates
+            For Each rate As VelratoMarbleTechnicianRate In _catalog.TechnicianRates
                 Dim unit = CInt(rate.WageUnit)
                 ' The editable WageUnit cell is DBNull unless the wage kind is Value.
                 ' WageUnitStored always keeps the catalog's unit.
