@@ -101,7 +101,7 @@ Partial Class FrmCrmCustomerFile
         Me.DocumentsGrid = New DevExpress.XtraGrid.GridControl()
         Me.DocumentsView = New DevExpress.XtraGrid.Views.Grid.GridView()
         Me.AttachmentsPage = New DevExpress.XtraTab.XtraTabPage()
-        Me.Attachments = New TelvaBex.UcSilaAttachments()
+        Me.Attachments = New TelvaBex.UcVelratoAttachments()
         Me.ColDoc_Id = New DevExpress.XtraGrid.Columns.GridColumn()
         Me.ColDoc_Caption = New DevExpress.XtraGrid.Columns.GridColumn()
         Me.ColDoc_DatabaseName = New DevExpress.XtraGrid.Columns.GridColumn()

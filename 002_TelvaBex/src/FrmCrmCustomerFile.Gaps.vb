@@ -1,0 +1,24 @@
+''' <summary>The "more" menu's items, each doing what its toolbar button does.</summary>
+Partial Public Class FrmCrmCustomerFile
+
+    Private Sub CrmOpenQuotation()
+        BtnQuotation_Click(BtnQuotation, EventArgs.Empty)
+    End Sub
+
+    Private Sub CrmOpenPartyCard()
+        BtnPartyCard_Click(BtnPartyCard, EventArgs.Empty)
+    End Sub
+
+    Private Sub CrmArchivePerson()
+        BtnArchive_Click(BtnArchive, EventArgs.Empty)
+    End Sub
+
+    Private Sub CrmShowLocation()
+        BtnLocation_Click(BtnLocation, EventArgs.Empty)
+    End Sub
+
+    Private Sub CrmReloadDetails()
+        BtnRefresh_Click(BtnRefresh, EventArgs.Empty)
+    End Sub
+
+End Class
