@@ -1,5 +1,14 @@
-''' <summary>The "more" menu's items, each doing what its toolbar button does.</summary>
+''' <summary>
+''' The first load run from Shown, and the "more" menu's items, each doing what its toolbar button
+''' does.
+''' </summary>
 Partial Public Class FrmCrmCustomerFile
+
+    ''' <summary>Reads the file and fills the card, then starts the counters and balance tile.</summary>
+    Private Sub RunFirstLoad()
+        SafeRun(AddressOf ReloadCore)
+        LoadCountersAsync()
+    End Sub
 
     Private Sub CrmOpenQuotation()
         BtnQuotation_Click(BtnQuotation, EventArgs.Empty)

@@ -12,8 +12,8 @@ Partial Public Class FrmCrmEditor
         VelratoWorkspaceThemeHelper.ApplyGrid(v)
         v.GroupPanelText = "اسحب عنوان عمود هنا لتجميع السجلات"
         v.OptionsClipboard.AllowCopy = DefaultBoolean.False
-        v.Appearance.Row.Font = New Drawing.Font("Segoe UI", 10)
-        v.Appearance.HeaderPanel.Font = New Drawing.Font("Segoe UI", 10)
+        v.Appearance.Row.Font = New System.Drawing.Font("Segoe UI", 10)
+        v.Appearance.HeaderPanel.Font = New System.Drawing.Font("Segoe UI", 10)
         ' Only columns that already exist on the view are covered, so the columns must be created
         ' before this is called.
         For Each c As DevExpress.XtraGrid.Columns.GridColumn In v.Columns
