@@ -430,7 +430,7 @@ Partial Public Class FrmCrmCustomerFile
         End If
         Dim activities = fileData.Tables("Activities").AsEnumerable().Where(Function(r) Convert.ToString(r("Status")) = "Open").ToList()
         ' A null DueDate is never overdue.
-        Dim overdue = activities.Count(Function(r) Not IsDBNull(r("DueDate")) AndAlso CDate(r("DueDate")) < Date.UtcNow)
+        Dim overdue = activities.Where(Function(r) Not IsDBNull(r("DueDate")) AndAlso CDate(r("DueDate")) < Date.UtcNow).Count()
         KpiActivitiesValue.Text = activities.Count.ToString("n0")
         KpiActivitiesCaption.Text = If(overdue > 0, "متابعات • " & overdue.ToString() & " متأخرة", "متابعات مفتوحة")
         ' كل حالة غير منتهية ولا مغلقة تُحسب مفتوحة كي لا تخفى المطالبات الجديدة.

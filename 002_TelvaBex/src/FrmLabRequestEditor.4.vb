@@ -293,7 +293,7 @@ Partial Public Class FrmLabRequestEditor
         ' Counts tests with no saved result, not tests left unapproved. For example, with six
         ' tests, four saved and one of those already approved, three are sent and two are reported
         ' as having no saved result.
-        Dim unapproved = Choices().Count(Function(item) Not item.HasReport)
+        Dim unapproved = Choices().Where(Function(item) Not item.HasReport).Count()
         Dim approved = LabResultService.ApproveReviewed(RequestContext, toPublish, CurrentUser)
         RefreshApproval()
         Dim archiveNote = ArchiveIfComplete()

@@ -394,7 +394,7 @@ Partial Public Class FrmMarbleEditor
 
     Private Sub ApplyCutFromButton()
         ' If no other line is checked, a hint is shown instead of copying.
-        Dim others As Integer = CheckedLines().Count(Function(x) Not Object.ReferenceEquals(x, _current))
+        Dim others As Integer = CheckedLines().Where(Function(x) Not Object.ReferenceEquals(x, _current)).Count()
         If others = 0 Then
             _cutTouched = False
             _applyNote = "حدّد البنود التي تريد التطبيق عليها"

@@ -195,8 +195,8 @@ Public Class FrmPermissionExplorer
         Dim filtered = FilteredExplanations()
         GridControlExplain.DataSource = filtered
 
-        Dim allowed = Explanations.Count(Function(item) item.Allowed)
-        Dim blocked = Explanations.Count(Function(item) item.Status = "غير متاحة")
+        Dim allowed = Explanations.Where(Function(item) item.Allowed).Count()
+        Dim blocked = Explanations.Where(Function(item) item.Status = "غير متاحة").Count()
         ' Denied is the remainder, e.g. 40 items, 30 allowed, 4 unavailable gives 6 denied. This
         ' assumes an unavailable item is never also Allowed. Counts use the full list, so changing
         ' the filter only changes the visible count.
