@@ -75,7 +75,7 @@ Partial Public Class FrmItem
             ' Clearing the grid on failure keeps rows from a previously loaded item from staying
             ' on screen.
             GridControlItemNisba.DataSource = GetEmptyItemNisbaTable()
-            FrmVelratoErrorDetails.ShowFailureWithSeverity("خطأ أثناء تحميل نسبة الصنف.", ex, "FrmItem.FillItemNisba", Me, "خطأ أثناء تحميل نسبة الصنف: " & ex.Message)
+            FrmVelratoErrorDetails.ShowFailure("خطأ أثناء تحميل نسبة الصنف.", ex, "FrmItem.FillItemNisba", Me, "خطأ أثناء تحميل نسبة الصنف: " & ex.Message)
         End Try
     End Function
 
@@ -117,7 +117,7 @@ Partial Public Class FrmItem
             End If
         Catch ex As Exception
 
-            FrmVelratoErrorDetails.ShowFailureWithSeverity("خطأ أثناء تحميل بيانات الهدايا.", ex, "FrmItem.FillItemGift", Me, "خطأ أثناء تحميل بيانات الهدايا: " & ex.Message)
+            FrmVelratoErrorDetails.ShowFailure("خطأ أثناء تحميل بيانات الهدايا.", ex, "FrmItem.FillItemGift", Me, "خطأ أثناء تحميل بيانات الهدايا: " & ex.Message)
         End Try
     End Function
 
