@@ -50,7 +50,7 @@ Partial Public Class FrmItemJardMemo
         UpdateCommandState()
         Dim result As LoadResult
         Try
-            result = Await Task.Run(Function() LoadMasterRows(request))
+            result = Await Task.Run(Function() LoadRowsCore(request))
         Catch ex As Exception
             ' A newer load or a closed form now owns the screen, so the loading flag and status
             ' are left to it.
@@ -119,7 +119,7 @@ Partial Public Class FrmItemJardMemo
                 GridView1.LayoutChanged()
 
                 Dim saveActivity = SaveStatus.BeginOperation()
-                Dim outcome As SaveOutcome = Await Task.Run(Function() SaveBatchToDatabase(batch, sessionNo))
+                Dim outcome As SaveOutcome = Await Task.Run(Function() ExecuteSaveChunk(sessionNo, batch))
                 ' Once disposed, the outcome is not applied to the grid.
                 If IsDisposed Then Return
                 ApplySaveOutcome(batch, outcome, saveActivity)
@@ -152,7 +152,7 @@ Partial Public Class FrmItemJardMemo
     End Function
 
     Private Async Function OpenSessionAsync(ByVal sessionNo As Long) As Task
-        Dim head As DataRow = Await Task.Run(Function() LoadMasterHeader(sessionNo))
+        Dim head As DataRow = Await Task.Run(Function() SilaItemJardMemoService.ReadSessionHeaderForScreen(sessionNo))
         If IsDisposed OrElse head Is Nothing Then Return
         ApplySessionHeader(head)
         Await ReloadRowsAsync()

@@ -29,9 +29,9 @@ Partial Public Class FrmItemJardMemo
 
             SetBusy(True, "جارٍ استرجاع المذكرة…")
             Try
-                ' Finally clears the busy state even if RestoreSession throws; the Catch clears it
+                ' Finally clears the busy state even if RestoreDeletedSession throws; the Catch clears it
                 ' again for failures in the later steps.
-                Await Task.Run(Sub() RestoreSession(memoSessionID))
+                Await Task.Run(Sub() SilaItemJardMemoService.RestoreDeletedSession(memoSessionID))
             Finally
                 SetBusy(False, Nothing)
             End Try
