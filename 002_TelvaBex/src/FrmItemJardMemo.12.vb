@@ -62,7 +62,7 @@ Partial Public Class FrmItemJardMemo
                 NewWorkspacePreviousSessionID = 0
                 targetSessionID = Await Task.Run(Function() FindSessionFromEmptyWorkspace(moveNext))
             Else
-                targetSessionID = Await Task.Run(Function() FindSessionInSheet(currentSessionID, moveNext))
+                targetSessionID = Await Task.Run(Function() SilaItemJardMemoService.FindAdjacentSession(currentSessionID, moveNext))
             End If
             ' The form may have been closed while the search was running.
             If IsDisposed Then Return

@@ -73,7 +73,7 @@ Partial Public Class FrmItemJardMemo
         Try
             ' The scope is read off the UI thread. If it fails, the previous filter ID, scope and
             ' text stay unchanged.
-            _categoryScope = Await Task.Run(Function() VelratoItemCategoryScope.GetScopeIDs(screenCategoryID))
+            _categoryScope = Await Task.Run(Function() SilaItemJardMemoService.LoadCategoryScope(screenCategoryID))
         Catch ex As Exception
             SetStatus("تعذر قراءة الفئة: " & ShortReason(ex))
             Exit Sub

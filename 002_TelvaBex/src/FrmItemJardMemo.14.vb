@@ -27,7 +27,7 @@ Partial Public Class FrmItemJardMemo
             Try
                 ' The check runs off the UI thread, and the Finally clears the busy state even
                 ' when the check throws, so the form is never left locked.
-                Readiness = Await Task.Run(Function() SilaItemJardMemoService.CheckMemoReadiness(db.SConnectionString, MemoID))
+                Readiness = Await Task.Run(Function() SilaItemJardMemoService.GetReadiness(MemoID))
             Finally
                 SetBusy(False)
             End Try
@@ -100,8 +100,8 @@ Partial Public Class FrmItemJardMemo
             Dim MemoApproval As SilaItemJardMemoSaveResult
             SetBusy(True, "جارٍ الترحيل…")
             Try
-                MemoApproval = Await Task.Run(Function() SilaItemJardMemoService.ApproveMemo(
-                    db.SConnectionString, MemoID, 0, 0, AllowApprovalWarning, ShiftNeed, AllowUncounted, AllowPartial))
+                MemoApproval = Await Task.Run(Function() SilaItemJardMemoService.ApproveSession(
+                    MemoID, ShiftNeed, AllowApprovalWarning, Nothing, AllowUncounted, AllowPartial))
             Finally
                 SetBusy(False)
             End Try
@@ -164,7 +164,7 @@ Partial Public Class FrmItemJardMemo
             Dim RefreshResult As SilaItemJardMemoRefreshResult
             SetBusy(True, "جارٍ تحديث الحركات بعد العد…")
             Try
-                RefreshResult = Await Task.Run(Function() SilaItemJardMemoService.RefreshMovementsAfterCount(db.SConnectionString, MemoID))
+                RefreshResult = Await Task.Run(Function() SilaItemJardMemoService.RollForwardSession(MemoID))
             Finally
                 SetBusy(False)
             End Try

@@ -28,7 +28,7 @@ Partial Public Class FrmItemJardMemo
             SetBusy(True, "جارٍ تجهيز المعاينة…")
             Dim preview As SilaItemJardMemoAutoFillPreview
             Try
-                preview = Await Task.Run(Function() SilaItemJardMemoEngine.PreviewAutoFill(SessionNo, Me.LatestStoreID, mode))
+                preview = Await Task.Run(Function() SilaItemJardMemoService.PreviewAutoFill(SessionNo, mode))
             Finally
                 ' Busy is cleared in Finally so a throwing engine call does not leave the form
                 ' locked. The Catch clears it again for errors raised elsewhere.
@@ -56,7 +56,7 @@ Partial Public Class FrmItemJardMemo
             SetBusy(True, "جارٍ التنفيذ على " & ItemsCountText(preview.RowCount, False) & "…")
             Dim result As SilaItemJardMemoAutoFillResult
             Try
-                result = Await Task.Run(Function() SilaItemJardMemoEngine.ApplyAutoFill(SessionNo, Me.LatestStoreID, mode))
+                result = Await Task.Run(Function() SilaItemJardMemoService.ExecuteAutoFill(SessionNo, mode))
             Finally
                 SetBusy(False, Nothing)
             End Try
@@ -108,7 +108,7 @@ Partial Public Class FrmItemJardMemo
                 SetBusy(True, "جارٍ إلغاء الاعتماد…")
                 Dim undoResult As SilaItemJardMemoUnapproveResult
                 Try
-                    undoResult = Await Task.Run(Function() SilaItemJardMemoEngine.UnapproveToDraft(SessionNo))
+                    undoResult = Await Task.Run(Function() SilaItemJardMemoService.UnapproveSession(SessionNo))
                 Finally
                     SetBusy(False, Nothing)
                 End Try
@@ -131,7 +131,7 @@ Partial Public Class FrmItemJardMemo
 
             SetBusy(True, "جارٍ إلغاء المسودة…")
             Try
-                Await Task.Run(Sub() SilaItemJardMemoEngine.DiscardDraft(SessionNo))
+                Await Task.Run(Sub() SilaItemJardMemoService.CancelSession(SessionNo))
             Finally
                 SetBusy(False, Nothing)
             End Try

@@ -105,7 +105,7 @@ Partial Public Class FrmItemJardMemo
         Dim idle As Boolean = Not _busy
         Dim hasSession As Boolean = OBJ.ToDec(SessionID.Text, Nothing) <> 0
         Dim edit As Boolean = idle AndAlso _canEditCounts
-        For Each button As Control In {BtnSaveLine, BtnDeleteLine, BtnPasteExcel, BtnAutoFill, BtnAutoNegative, BtnAutoUncounted, BtnAutoZero, BtnApprove, BtnCancelSession}
+        For Each button As Control In {BtnSaveLine, BtnDeleteLine, BtnPasteExcel, BtnAutoFill, BtnAutoNegative, BtnAutoUncounted, BtnAutoZero, BtnApprove}
             button.Enabled = edit
         Next
         BtnNew.Enabled = idle AndAlso Not _noBook
@@ -115,6 +115,8 @@ Partial Public Class FrmItemJardMemo
         BtnRefreshDiff.Enabled = idle AndAlso hasSession
         BtnPrint.Enabled = idle AndAlso hasSession
         BtnRestoreSession.Enabled = idle AndAlso CurrentSessionDeleted
+        ' Cancel discards a draft or takes an approved memo back to draft.
+        BtnCancelSession.Enabled = idle AndAlso hasSession AndAlso Not CurrentSessionDeleted
         PhysicalKmia.Properties.ReadOnly = Not edit
     End Sub
 
