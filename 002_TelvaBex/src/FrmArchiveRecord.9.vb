@@ -112,7 +112,7 @@ Partial Public Class FrmArchiveRecord
             NoteSave.Text = If(noteOperation = "Edit", "حفظ التصحيح", If(noteOperation = "Hide", "حفظ سبب الإخفاء", If(noteReplyId = Guid.Empty, "إضافة ملاحظة", "حفظ الرد")))
         End If
         Try
-            Dim notes = Await Task.Run(Function() reviewStore.LoadNotes(requestedFile))
+            Dim notes = Await Task.Run(Function() reviewStore.ReadNotes(requestedFile))
             Dim events = Await Task.Run(Function() reviewStore.LoadEvents(requestedFile))
             ' Both awaits can outlast the request: a newer load, a change of file, or disposal of
             ' the form means these results are stale and must not reach the grids.

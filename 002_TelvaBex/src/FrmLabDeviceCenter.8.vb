@@ -28,7 +28,7 @@ Partial Public Class FrmLabDeviceCenter
                 SetStatus("سيلا يستمع الآن على المنفذ " & port.ToString(System.Globalization.CultureInfo.CurrentCulture) & " لجهاز " & listener.InstrumentName & ". جرّب الإرسال من الجهاز أو من المحاكي.", False)
                 Return
             End If
-            Dim available = Await System.Threading.Tasks.Task.Run(Function() LabDeviceListener.IsPortAvailable(port))
+            Dim available = Await System.Threading.Tasks.Task.Run(Function() LabDeviceListener.IsPortFree(port))
             If Not IsLive() Then Return
             If available Then
                 SetStatus(serviceNote & "المنفذ " & port.ToString(System.Globalization.CultureInfo.CurrentCulture) & " متاح على هذا الكمبيوتر ولا أحد يستمع عليه بعد؛ احفظ الإعداد مع تفعيل الاستقبال.", False)
