@@ -13,7 +13,7 @@ Partial Public Class FrmLabRequestEditor
         ' If two tests share a name, the first match wins.
         If view Is GroupedView AndAlso handle >= 0 Then
             Dim name = GroupedTestOf(handle)
-            Return If(name Is Nothing, Nothing, Choices().FirstOrDefault(Function(item) item.DisplayName = name))
+            Return If(name Is Nothing, Nothing, Choices().FirstOrDefault(Function(item) item.DisplayName = name.TestName))
         End If
         Return TryCast(view.GetRow(handle), ServiceChoice)
     End Function
@@ -293,7 +293,7 @@ Partial Public Class FrmLabRequestEditor
         ' Counts tests with no saved result, not tests left unapproved. For example, with six
         ' tests, four saved and one of those already approved, three are sent and two are reported
         ' as having no saved result.
-        Dim unapproved = Choices().Count(Function(item) Not item.HasReport)
+        Dim unapproved = Choices().Where(Function(item) Not item.HasReport).Count()
         Dim approved = LabResultService.ApproveReviewed(RequestContext, toPublish, CurrentUser)
         RefreshApproval()
         Dim archiveNote = ArchiveIfComplete()
