@@ -9,7 +9,7 @@ Public Module FendaTraedAssetAutoDepreciationService
         As FendaTraedAssetAutoDepreciationResult
 
         Dim r As New FendaTraedAssetAutoDepreciationResult With {.Success = False, .Skipped = True}
-        If (VelratoBranchMode.IsBranchDatabase) Then
+        If (SilaBranchMode.IsBranchDatabase) Then
             r.Message = "إهلاك الأصول يُرحَّل في الشركة."
             Return r
         End If

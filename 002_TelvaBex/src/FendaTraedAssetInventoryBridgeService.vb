@@ -62,7 +62,7 @@ Public Module FendaTraedAssetInventoryBridgeService
     ''' that store. A StoreID of 0 or less means the user is not limited to one store.
     ''' </summary>
     Private Sub RequireBridgeAccess(storeId As Long)
-        If Not VelratoPermissionEvaluator.EvaluateLegacyPermission("BarFixedAssetInventoryTransfer", False).ExecuteAllowed Then
+        If Not SilaPermissionEvaluator.EvaluateLegacyPermission("BarFixedAssetInventoryTransfer", False).ExecuteAllowed Then
             Throw New UnauthorizedAccessException("ليس لديك صلاحية تحويل الأصول والمخزون.")
         End If
         If storeId <= 0 OrElse Not FendaTraedAssetUnitOfWork.Exists("SELECT 1 FROM dbo.TblStore WHERE StoreID=" & storeId) Then

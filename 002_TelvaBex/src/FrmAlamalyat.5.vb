@@ -69,7 +69,7 @@ Partial Public Class FrmAlamalyat
         OperationSheetName.Text = SelectedSheetName
         ' The creation permission is checked only while AmalyaNo is zero, which marks a new
         ' operation. An empty string means allowed.
-        VelratoDocumentClassificationBinding.Attach(Me, ClassificationEditor, Function() New VelratoDocumentClassificationIdentity("operation", OBJ.ToDec(AmalyaNo.Text), 0), Function() If(OBJ.ToDec(AmalyaNo.Text) = 0 AndAlso Not IsNothing(UserDr) AndAlso Not VelratoPermissionEvaluator.CanExecuteResource("hospital.operations", "Create", OBJ.ToDec(UserDr("BarHospitalAmalya")) <> 0), "لا تملك صلاحية إنشاء العمليات.", ""), Nothing, AmalyaNo, QaidID, ClassificationEditor.DocumentClassification)
+        VelratoDocumentClassificationBinding.Attach(Me, ClassificationEditor, Function() New VelratoDocumentClassificationIdentity("operation", OBJ.ToDec(AmalyaNo.Text), 0), Function() If(OBJ.ToDec(AmalyaNo.Text) = 0 AndAlso Not IsNothing(UserDr) AndAlso Not SilaPermissionEvaluator.CanExecuteResource("hospital.operations", "Create", OBJ.ToDec(UserDr("BarHospitalAmalya")) <> 0), "لا تملك صلاحية إنشاء العمليات.", ""), Nothing, AmalyaNo, QaidID, ClassificationEditor.DocumentClassification)
 
         MyDt.Columns.Add("IDNumber", GetType(Integer))
         MyDt.Columns.Add("AmalyaNo", GetType(Integer))
@@ -81,7 +81,7 @@ Partial Public Class FrmAlamalyat
         SaveDate.Text = Format(Now.Date, "yyyy-MM-dd")
         ' Without edit access, the value column cannot take focus and the register is hidden, so
         ' it is never bound below.
-        If Not IsNothing(UserDr) AndAlso Not VelratoPermissionEvaluator.CanExecute("hospital.editoperations.access", OBJ.ToDec(UserDr("ChEditAlamalyat")) <> 0) Then
+        If Not IsNothing(UserDr) AndAlso Not SilaPermissionEvaluator.CanExecute("hospital.editoperations.access", OBJ.ToDec(UserDr("ChEditAlamalyat")) <> 0) Then
             GridView1.Columns.ColumnByName(G_doc_alqema.Name).OptionsColumn.AllowFocus = False
             TabRegister.PageVisible = False
             BtnSearch.Visible = False

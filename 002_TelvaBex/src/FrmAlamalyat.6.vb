@@ -8,12 +8,12 @@ Partial Public Class FrmAlamalyat
             ' A zero operation number means create, so the create permission applies. Any other
             ' number needs the edit permission.
             If OBJ.ToDec(AmalyaNo.Text, Nothing) = 0 Then
-                If Not VelratoPermissionEvaluator.CanExecuteResource("hospital.operations", "Create", OBJ.ToDec(UserDr("BarHospitalAmalya"), Nothing) <> 0) Then
+                If Not SilaPermissionEvaluator.CanExecuteResource("hospital.operations", "Create", OBJ.ToDec(UserDr("BarHospitalAmalya"), Nothing) <> 0) Then
                     XtraMessageBox.Show("عذرًا... ليست لديك صلاحية إنشاء هذا المستند.", "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Sub
                 End If
             Else
-                If Not VelratoPermissionEvaluator.CanExecute("hospital.editoperations.access", OBJ.ToDec(UserDr("ChEditAlamalyat"), Nothing) <> 0) Then
+                If Not SilaPermissionEvaluator.CanExecute("hospital.editoperations.access", OBJ.ToDec(UserDr("ChEditAlamalyat"), Nothing) <> 0) Then
                     XtraMessageBox.Show("عذرًا... ليست لديك صلاحية تعديل هذا المستند.", "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Sub
                 End If

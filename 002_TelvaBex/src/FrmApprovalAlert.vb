@@ -348,8 +348,8 @@ Public Class FrmApprovalAlert
         If row Is Nothing OrElse Not IsCurrentCompany(row) Then _
             StatusLabel.Text = "اختر تنبيهًا من الشبكة أولًا." : Return Nothing
         ' The branch lock note is only shown. The invoice still opens.
-        Dim lockNote As String = If(VelratoBranchMode.IsBranchDatabase,
-            VelratoBranchMode.SeededLockNote(SilaBranchHeader.Invoice, row.FatoraID, row.Sheet), String.Empty)
+        Dim lockNote As String = If(SilaBranchMode.IsBranchDatabase,
+            SilaBranchMode.SeededLockNote(SilaBranchHeader.Invoice, row.FatoraID, row.Sheet), String.Empty)
         If lockNote.Length > 0 Then StatusLabel.Text = lockNote
         Dim fatora As New FrmFatora With {
             .FormType_Number = CInt(row.BookType),

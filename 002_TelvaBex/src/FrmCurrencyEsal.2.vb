@@ -250,7 +250,7 @@ Partial Public Class FrmCurrencyEsal
 
         Dim recordContext As VelratoPermissionContext = Nothing
         If Not VelratoReceiptPrintRecordContext.TryCreate(table.Rows(0), receiptID, sheetID, receiptType, recordContext) Then Return False
-        Return VelratoPermissionEvaluator.Evaluate(SilaPermissionCatalog.ReceiptPermissionKey(receiptType, "Print"), recordContext).ExecuteAllowed
+        Return SilaPermissionEvaluator.Evaluate(SilaPermissionCatalog.ReceiptPermissionKey(receiptType, "Print"), recordContext).ExecuteAllowed
     End Function
 
     Private Sub HideCurrencyNumberAliases(ByVal sender As Object, ByVal e As EventArgs) Handles GridControl1.DataSourceChanged, GridControl2.DataSourceChanged

@@ -16,10 +16,10 @@ Partial Public Class FrmCurrencyEsal
             End If
             ' The branch check only needs to know whether any charge lines exist, so it gets 1
             ' when the grid has lines and 0 otherwise.
-            If VelratoBranchMode.IsBranchDatabase AndAlso
-               VelratoBranchMode.RefuseChargeLines(Me, OBJ.ToDec(EsalID.Text), DocumentType_Sheet, If(_chargeGrid Is Nothing OrElse Not _chargeGrid.HasLines, 0, 1), Nothing) Then Return
-            If VelratoBranchMode.IsBranchDatabase AndAlso
-               VelratoBranchMode.RefuseSeededDocument(Me, SilaBranchHeader.Receipt, OBJ.ToDec(EsalID.Text), DocumentType_Sheet) Then Return
+            If SilaBranchMode.IsBranchDatabase AndAlso
+               SilaBranchMode.RefuseChargeLines(Me, OBJ.ToDec(EsalID.Text), DocumentType_Sheet, If(_chargeGrid Is Nothing OrElse Not _chargeGrid.HasLines, 0, 1), Nothing) Then Return
+            If SilaBranchMode.IsBranchDatabase AndAlso
+               SilaBranchMode.RefuseSeededDocument(Me, SilaBranchHeader.Receipt, OBJ.ToDec(EsalID.Text), DocumentType_Sheet) Then Return
             ' This edit-state check runs before any field validation, so a locked or non-suspended
             ' receipt is refused without other prompts.
             If Not SilaReceiptLifecycle.CanEdit(OBJ.ToDec(EsalID.Text), OBJ.ToDec(DocumentWait.Text), DonDocumentLable.Visible, FormType_Number) Then
@@ -191,7 +191,7 @@ Partial Public Class FrmCurrencyEsal
                 End If
             Else
                 If DocumentNo.Text.Trim = "" Then DocumentNo.Text = EsalID.Text.Trim
-                If Not VelratoPermissionEvaluator.CanExecuteReceipt(FormType_Number, "EditDraft", True) Then
+                If Not SilaPermissionEvaluator.CanExecuteReceipt(FormType_Number, "EditDraft", True) Then
                     XtraMessageBox.Show("عذرأ... ليـس لديك الصلاحيـات الازمـة!", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation) : Return
                 ElseIf Not IsNothing(e) AndAlso XtraMessageBox.Show("هـل تريد تأكيد تعديل الـبيانات ؟", "رسـالة", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = DialogResult.No Then
                     Return

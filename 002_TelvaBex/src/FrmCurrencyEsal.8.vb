@@ -16,11 +16,11 @@ Partial Public Class FrmCurrencyEsal
         ' If a fast save is still running, the click is queued to run again later and this call
         ' stops, so a delete never overlaps a save.
         If DeferWhileFastSaving(Sub() BtnDelete_Click(sender, e)) Then Exit Sub
-        If VelratoBranchMode.IsBranchDatabase AndAlso
-           VelratoBranchMode.RefuseSeededDocument(Me, SilaBranchHeader.Receipt, OBJ.ToDec(EsalID.Text), DocumentType_Sheet, True) Then Exit Sub
+        If SilaBranchMode.IsBranchDatabase AndAlso
+           SilaBranchMode.RefuseSeededDocument(Me, SilaBranchHeader.Receipt, OBJ.ToDec(EsalID.Text), DocumentType_Sheet, True) Then Exit Sub
         If OBJ.ToDec(EsalID.Text) = 0 Then Exit Sub
 
-        If Not VelratoPermissionEvaluator.CanExecuteReceipt(FormType_Number, "Delete", showError:=True) Then
+        If Not SilaPermissionEvaluator.CanExecuteReceipt(FormType_Number, "Delete", showError:=True) Then
             XtraMessageBox.Show("عذرًا... ليست لديك صلاحية حذف هذا الإيصال.", "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If

@@ -7,8 +7,8 @@ Partial Public Class FrmEsal
         ' When the save in progress makes this return True, the click is replayed later through
         ' the lambda, so this call must exit without touching anything.
         If DeferWhileFastSaving(Sub() BtnDelete_Click(sender, e)) Then Exit Sub
-        If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseSeededDocument(Me, SilaBranchHeader.Receipt, OBJ.ToDec(EsalID.Text, Nothing), DocumentType_Sheet, True) Then Exit Sub
-        If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseAnsweredDocument(Me, SilaBranchHeader.Receipt, OBJ.ToDec(EsalID.Text, Nothing), DocumentType_Sheet, True) Then Exit Sub
+        If SilaBranchMode.IsBranchDatabase AndAlso SilaBranchMode.RefuseSeededDocument(Me, SilaBranchHeader.Receipt, OBJ.ToDec(EsalID.Text, Nothing), DocumentType_Sheet, True) Then Exit Sub
+        If SilaBranchMode.IsBranchDatabase AndAlso SilaBranchMode.RefuseAnsweredDocument(Me, SilaBranchHeader.Receipt, OBJ.ToDec(EsalID.Text, Nothing), DocumentType_Sheet, True) Then Exit Sub
 
 
         ' An id of zero means no receipt is loaded, so there is nothing to delete.
@@ -16,7 +16,7 @@ Partial Public Class FrmEsal
             Exit Sub
         End If
 
-        If Not VelratoPermissionEvaluator.CanExecuteReceipt(FormType_Number, "Delete", True) Then
+        If Not SilaPermissionEvaluator.CanExecuteReceipt(FormType_Number, "Delete", True) Then
             XtraMessageBox.Show("عذرًا... ليست لديك صلاحية حذف هذا الإيصال.", "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
         End If
@@ -69,7 +69,7 @@ Partial Public Class FrmEsal
         If Not IsLoadingEsal AndAlso DeferWhileFastSaving(Sub() BtnNew_Click(sender, e)) Then Exit Sub
 
         ' Passing e as Nothing skips the create-permission check.
-        If Not IsNothing(e) AndAlso Not VelratoPermissionEvaluator.CanExecuteReceipt(FormType_Number, "Create", True) Then
+        If Not IsNothing(e) AndAlso Not SilaPermissionEvaluator.CanExecuteReceipt(FormType_Number, "Create", True) Then
             XtraMessageBox.Show("عذرًا... ليست لديك صلاحية إنشاء هذا الإيصال.", "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
         End If
@@ -272,7 +272,7 @@ Partial Public Class FrmEsal
             table.Rows(0), receiptID, sheetID, receiptType, context) Then
             Return False
         End If
-        Return VelratoPermissionEvaluator.Evaluate(
+        Return SilaPermissionEvaluator.Evaluate(
             SilaPermissionCatalog.ReceiptPermissionKey(receiptType, "Print"),
             context, False).ExecuteAllowed
     End Function

@@ -168,8 +168,8 @@ Partial Public Class FrmEsal
     End Sub
 
     Sub SaveEsalAndFatora(ByVal TempFatoraID As Long, ByVal TempFatoraDocumentType As Long, Optional ByVal refreshSettlement As Boolean = True)
-        If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseSeededDocument(Me, SilaBranchHeader.Receipt, OBJ.ToDec(EsalID.Text, Nothing), DocumentType_Sheet) Then Exit Sub
-        If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseAnsweredDocument(Me, SilaBranchHeader.Receipt, OBJ.ToDec(EsalID.Text, Nothing), DocumentType_Sheet) Then Exit Sub
+        If SilaBranchMode.IsBranchDatabase AndAlso SilaBranchMode.RefuseSeededDocument(Me, SilaBranchHeader.Receipt, OBJ.ToDec(EsalID.Text, Nothing), DocumentType_Sheet) Then Exit Sub
+        If SilaBranchMode.IsBranchDatabase AndAlso SilaBranchMode.RefuseAnsweredDocument(Me, SilaBranchHeader.Receipt, OBJ.ToDec(EsalID.Text, Nothing), DocumentType_Sheet) Then Exit Sub
         Try
 
             Dim Condition As String = "(EsalID=" & OBJ.ToDec(EsalID.Text, Nothing) & " AND EsalDocumentType=" & OBJ.ToDec(DocumentType.Text, Nothing) & " AND FatoraID=" & OBJ.ToDec(TempFatoraID, Nothing) & " AND FatoraDocumentType=" & OBJ.ToDec(TempFatoraDocumentType, Nothing) & ")"
@@ -214,8 +214,8 @@ Partial Public Class FrmEsal
             Dim TempFatoraDocumentType = OBJ.ToDec(GridView2.GetFocusedRowCellDisplayText(colDocumentType), Nothing)
 
             If OBJ.ToDec(IDNumber, Nothing) = 0 Or OBJ.ToDec(TempFatoraID, Nothing) = 0 Or OBJ.ToDec(TempFatoraDocumentType, Nothing) = 0 Then Exit Sub
-            If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseSeededDocument(Me, SilaBranchHeader.Receipt, OBJ.ToDec(EsalID.Text, Nothing), DocumentType_Sheet) Then Exit Sub
-            If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseAnsweredDocument(Me, SilaBranchHeader.Receipt, OBJ.ToDec(EsalID.Text, Nothing), DocumentType_Sheet) Then Exit Sub
+            If SilaBranchMode.IsBranchDatabase AndAlso SilaBranchMode.RefuseSeededDocument(Me, SilaBranchHeader.Receipt, OBJ.ToDec(EsalID.Text, Nothing), DocumentType_Sheet) Then Exit Sub
+            If SilaBranchMode.IsBranchDatabase AndAlso SilaBranchMode.RefuseAnsweredDocument(Me, SilaBranchHeader.Receipt, OBJ.ToDec(EsalID.Text, Nothing), DocumentType_Sheet) Then Exit Sub
 
             If XtraMessageBox.Show("هل تريد تأكـيـد حذف الفاتورة [ " & GridView2.GetFocusedRowCellDisplayText(colFatoraID) & " - " & GridView2.GetFocusedRowCellDisplayText(colTreeName) & " ] من قيد الإيصال ؟", "تأكيد الـحـذف", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2) = DialogResult.No Then
                 Exit Sub

@@ -25,7 +25,7 @@ Partial Public Class FrmEsal
         If String.IsNullOrWhiteSpace(CompanySource) Then Exit Sub
         Dim CompanyFormat As VelratoNumberFormat.Snapshot = VelratoNumberFormat.Capture(CompanySource)
         If EsalID <= 0 OrElse DocumentType <= 0 Then Exit Sub
-        If Not VelratoPermissionEvaluator.CanExecuteReceipt(FormType, "Print") Then DevExpress.XtraEditors.XtraMessageBox.Show("عذرًا... ليست لديك صلاحية طباعة هذا الإيصال.", "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Exclamation) : Exit Sub
+        If Not SilaPermissionEvaluator.CanExecuteReceipt(FormType, "Print") Then DevExpress.XtraEditors.XtraMessageBox.Show("عذرًا... ليست لديك صلاحية طباعة هذا الإيصال.", "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Exclamation) : Exit Sub
 
         Dim StteingPrint As New PrinterSettings()
         Dim PrinterName As String = StteingPrint.PrinterName

@@ -99,7 +99,7 @@ Partial Public Class FrmFatora
     Private Async Function StartNewInvoiceForUserAsync(ByVal sender As System.Object, ByVal e As System.EventArgs) As Task
 
         ' A call with no event args skips the permission check.
-        If Not IsNothing(e) AndAlso Not VelratoPermissionEvaluator.CanExecuteDocument(FormType_Number, "Create", True) Then
+        If Not IsNothing(e) AndAlso Not SilaPermissionEvaluator.CanExecuteDocument(FormType_Number, "Create", True) Then
             DevExpress.XtraEditors.XtraMessageBox.Show("عذرًا... ليست لديك صلاحية إنشاء هذا المستند.", "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Function
         End If

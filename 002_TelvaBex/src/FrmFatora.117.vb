@@ -30,7 +30,7 @@ Partial Public Class FrmFatora
 
                 ' Prices show only when the user has the ShowSarPay right and prices are not
                 ' hidden for this base type. Both must hold.
-                Dim allowSar = VelratoPermissionEvaluator.CanExecuteLegacyField("ShowSarPay", True) _
+                Dim allowSar = SilaPermissionEvaluator.CanExecuteLegacyField("ShowSarPay", True) _
                                AndAlso Not OrderWfPermitPricesHidden(readContext.BaseType)
                 ' Columns allowed when prices are hidden. Matching ignores case, so "itemname"
                 ' still matches.
@@ -110,7 +110,7 @@ Partial Public Class FrmFatora
                             ' price rights were granted at the start but are gone now, nothing
                             ' prints.
                             If Not IsSavedInvoicePrintOutputAllowed(readContext, True) OrElse
-                               (allowSar AndAlso Not VelratoPermissionEvaluator.CanExecuteLegacyField("ShowSarPay", True)) Then
+                               (allowSar AndAlso Not SilaPermissionEvaluator.CanExecuteLegacyField("ShowSarPay", True)) Then
                                 Return
                             End If
                             printableComponentLink1.CreateDocument()
@@ -125,7 +125,7 @@ Partial Public Class FrmFatora
                                 ' A third check runs just before the preview opens. Every early
                                 ' return skips the history entry.
                                 If Not IsSavedInvoicePrintOutputAllowed(readContext, True) OrElse
-                                   (allowSar AndAlso Not VelratoPermissionEvaluator.CanExecuteLegacyField("ShowSarPay", True)) Then
+                                   (allowSar AndAlso Not SilaPermissionEvaluator.CanExecuteLegacyField("ShowSarPay", True)) Then
                                     Return
                                 End If
                                 FrmReport1.ShowDialog(Me)

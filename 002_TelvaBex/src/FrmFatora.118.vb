@@ -9,7 +9,7 @@ Partial Public Class FrmFatora
         ' completed can be cleared. Anything else only raises the locked-edit notice.
         If TelvaBexModule.OBJ.ToDec(Me.DocumentWait.Text, Nothing) <> 1 OrElse TelvaBexModule.OBJ.ToDec(Me.Del.Text, Nothing) <> 0 OrElse Me.DonDocumentLable.Visible = True Then
             Me.NotifyLockedEditAttempt()
-        ElseIf Not VelratoPermissionEvaluator.CanExecuteLegacyField("ChRemoveFatoraItem", True) OrElse Me.DonDocumentLable.Visible = True OrElse TelvaBexModule.OBJ.ToDec(Me.FatoraID.Text, Nothing) > 0 AndAlso TelvaBexModule.OBJ.ToDec(Me.DocumentWait.Text, Nothing) <> 1 Then
+        ElseIf Not SilaPermissionEvaluator.CanExecuteLegacyField("ChRemoveFatoraItem", True) OrElse Me.DonDocumentLable.Visible = True OrElse TelvaBexModule.OBJ.ToDec(Me.FatoraID.Text, Nothing) > 0 AndAlso TelvaBexModule.OBJ.ToDec(Me.DocumentWait.Text, Nothing) <> 1 Then
             '. ودى معلومات لاى شخص يقوم بتعديل الكود الخاص بعمليات الحذف, 
             '. فى حالة لو كانوا عايزين يخلو فيه كناري يقول التفاصيل ايضا بيتم مسحها 
             '. لازم التعديل يكون في التعديل الفردى وتعديل الاصناف

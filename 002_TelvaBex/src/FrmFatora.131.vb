@@ -14,7 +14,7 @@ Partial Public Class FrmFatora
         Dim printBatch As CashierPrintBatch = Nothing
         Try
             ' BR-INV-06/07: Refuse while a seeded suspend row locks this invoice.
-            If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseSeededSuspend(Me, SilaBranchHeader.Invoice,
+            If SilaBranchMode.IsBranchDatabase AndAlso SilaBranchMode.RefuseSeededSuspend(Me, SilaBranchHeader.Invoice,
                 OBJ.ToDec(FatoraID.Text), DocumentType_Sheet) Then Exit Sub
             ' The batch exists only when print recovery is on and the sheet is a restaurant one.
             ' Every use below checks it for Nothing.
@@ -31,7 +31,7 @@ Partial Public Class FrmFatora
             ' A saved document that is not already waiting is suspended here. This branch always
             ' ends with Exit Sub.
             If OBJ.ToDec(FatoraID.Text) > 0 AndAlso OBJ.ToDec(DocumentWait.Text) = 0 Then
-                If Not VelratoPermissionEvaluator.CanExecuteDocument(FormType_Number, "Cancel", False) Then
+                If Not SilaPermissionEvaluator.CanExecuteDocument(FormType_Number, "Cancel", False) Then
                     XtraMessageBox.Show(Me, "لا تتوفر صلاحية تعليق هذا المستند.", "الصلاحيات",
                                         MessageBoxButtons.OK, MessageBoxIcon.Information)
                     Exit Sub
@@ -124,7 +124,7 @@ Partial Public Class FrmFatora
                 CurrFatoraAlbaqy.Text = 0
 
                 If IsIntegratedExpenseDocument Then
-                    If Not VelratoPermissionEvaluator.CanExecuteDocument(FormType_Number, "Edit", True) OrElse
+                    If Not SilaPermissionEvaluator.CanExecuteDocument(FormType_Number, "Edit", True) OrElse
                        Not CommitInvoiceDocumentAtomic(1, False, Nothing, Nothing) Then Exit Sub
                 Else
                     ' Read once before EditTblFatora, so both the busy caption and the SaveTblQaid

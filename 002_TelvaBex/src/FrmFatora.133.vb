@@ -32,7 +32,7 @@ Partial Public Class FrmFatora
         ' picker.
         If OBJ.ToDec(FatoraID.Text, Nothing) > 0 Then
             If OBJ.ToDec(Del.Text, Nothing) <> 0 Then Exit Sub
-            If Not VelratoPermissionEvaluator.CanExecuteDocument(FormType_Number, "Edit", True) Then Exit Sub
+            If Not SilaPermissionEvaluator.CanExecuteDocument(FormType_Number, "Edit", True) Then Exit Sub
             If IsIntegratedExpenseDocument AndAlso OBJ.ToDec(DocumentWait.Text, Nothing) <> 1 Then
                 XtraMessageBox.Show("ألغِ اعتماد الفاتورة أولاً، ثم غيّر مخزنها وأعد اعتمادها.", "تغيير المخزن", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Exit Sub

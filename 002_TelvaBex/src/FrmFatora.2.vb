@@ -237,9 +237,9 @@ Partial Public Class FrmFatora
         ' The dimensions editor stays disabled during the initial load, while an item entry is
         ' pending, or without Edit permission.
         BarMarbleDimensions.Enabled = marbleVisible AndAlso Not InvoiceInitialLoadPending AndAlso Not HasPendingItemEntry() AndAlso
-                                      VelratoPermissionEvaluator.CanExecuteDocument(FormType_Number, "Edit", False)
+                                      SilaPermissionEvaluator.CanExecuteDocument(FormType_Number, "Edit", False)
         Dim marblePrintable = canSaleLine AndAlso HasSavedMarbleDetails() AndAlso
-                              VelratoPermissionEvaluator.CanExecuteDocument(FormType_Number, "Print", False)
+                              SilaPermissionEvaluator.CanExecuteDocument(FormType_Number, "Print", False)
         Dim wagesVisible = marblePrintable AndAlso SilaMarbleRuntime.CanViewWages()
         Dim salePricesVisible = marblePrintable AndAlso SilaMarbleRuntime.CanViewSalePrices()
         BarMarblePrint.Visibility = If(marblePrintable, DevExpress.XtraBars.BarItemVisibility.Always, DevExpress.XtraBars.BarItemVisibility.Never)

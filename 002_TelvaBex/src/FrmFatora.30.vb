@@ -280,7 +280,7 @@ Partial Public Class FrmFatora
             Return False
         End If
 
-        Return VelratoPermissionEvaluator.Evaluate(
+        Return SilaPermissionEvaluator.Evaluate(
             SilaPermissionCatalog.DocumentPermissionKey(context.BaseType, "Print"),
             recordContext,
             False).ExecuteAllowed
@@ -297,7 +297,7 @@ Partial Public Class FrmFatora
 
         ' If the sale-price permission has changed since the context was captured, output is
         ' refused. This prevents printing with the old price visibility.
-        If context.SalePricesAllowed <> VelratoPermissionEvaluator.CanExecuteLegacyField("ShowSarPay", True) Then
+        If context.SalePricesAllowed <> SilaPermissionEvaluator.CanExecuteLegacyField("ShowSarPay", True) Then
             Return False
         End If
 
@@ -395,7 +395,7 @@ Partial Public Class FrmFatora
         Dim showItemPurchasePrices = showSarPay AndAlso SilaInventoryReportQueryPolicy.CanViewCosts()
         SilaInventoryReportQueryPolicy.ProtectInvoiceReport(
             report, showSarPay, showItemPurchasePrices,
-            VelratoPermissionEvaluator.CanExecute("inventory.balance.access", False))
+            SilaPermissionEvaluator.CanExecute("inventory.balance.access", False))
 
         ' For base type 14, the manufacturing header is rebuilt with costs hidden.
         If context.BaseType = 14 AndAlso Not showItemPurchasePrices Then

@@ -31,7 +31,7 @@ Partial Public Class FrmFatora
         ' and on DocumentWait.
         Dim requiredState As String = If(Don AndAlso OBJ.ToDec(FatoraID.Text) <> 0, String.Empty, VelratoDocumentStateAction.EditActionFor(OBJ.ToDec(FatoraID.Text) = 0, OBJ.ToDec(DocumentWait.Text)))
         If requiredState <> String.Empty AndAlso
-           Not VelratoPermissionEvaluator.CanExecuteDocument(FormType_Number, requiredState, True) Then
+           Not SilaPermissionEvaluator.CanExecuteDocument(FormType_Number, requiredState, True) Then
             XtraMessageBox.Show(VelratoDocumentStateAction.EditDeniedMessage(requiredState),
                                 "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False

@@ -52,7 +52,7 @@ Partial Public Class FrmFatora
             ' The permission check runs only when a user row is loaded. With no user row, the card
             ' opens without a check.
             If IsNothing(UserDr) = False Then
-                If VelratoPermissionEvaluator.EvaluateLegacyField("BarCustomer", True) = False Then
+                If SilaPermissionEvaluator.EvaluateLegacyField("BarCustomer", True) = False Then
                     XtraMessageBox.Show("عذرأ... ليـس لديك الصلاحيـات الازمـة!", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If
@@ -132,7 +132,7 @@ Partial Public Class FrmFatora
             ' This is the same sequence as the customer branch, but it uses the supplier
             ' permission and the "BarSupplier" card key.
             If IsNothing(UserDr) = False Then
-                If VelratoPermissionEvaluator.EvaluateLegacyField("BarSupplier", True) = False Then
+                If SilaPermissionEvaluator.EvaluateLegacyField("BarSupplier", True) = False Then
                     XtraMessageBox.Show("عذرأ... ليـس لديك الصلاحيـات الازمـة!", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If
@@ -189,7 +189,7 @@ Partial Public Class FrmFatora
             End If
         ElseIf FormType_Number = 3 Then
             If IsNothing(UserDr) = False Then
-                If VelratoPermissionEvaluator.EvaluateLegacyField("BarCustomer", True) = False Then
+                If SilaPermissionEvaluator.EvaluateLegacyField("BarCustomer", True) = False Then
                     XtraMessageBox.Show("عذرأ... ليـس لديك الصلاحيـات الازمـة!", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If
@@ -246,7 +246,7 @@ Partial Public Class FrmFatora
             End If
         ElseIf FormType_Number = 4 Then
             If IsNothing(UserDr) = False Then
-                If VelratoPermissionEvaluator.EvaluateLegacyField("BarSupplier", True) = False Then
+                If SilaPermissionEvaluator.EvaluateLegacyField("BarSupplier", True) = False Then
                     XtraMessageBox.Show("عذرأ... ليـس لديك الصلاحيـات الازمـة!", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If
@@ -303,7 +303,7 @@ Partial Public Class FrmFatora
             End If
         ElseIf FormType_Number = 5 Or FormType_Number = 17 Then
             If IsNothing(UserDr) = False Then
-                If VelratoPermissionEvaluator.EvaluateLegacyField("BarCustomer", True) = False Then
+                If SilaPermissionEvaluator.EvaluateLegacyField("BarCustomer", True) = False Then
                     XtraMessageBox.Show("عذرأ... ليـس لديك الصلاحيـات الازمـة!", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If
@@ -360,7 +360,7 @@ Partial Public Class FrmFatora
             End If
         ElseIf FormType_Number = 13 Or FormType_Number = 18 Then
             If IsNothing(UserDr) = False Then
-                If VelratoPermissionEvaluator.EvaluateLegacyField("BarSupplier", True) = False Then
+                If SilaPermissionEvaluator.EvaluateLegacyField("BarSupplier", True) = False Then
                     XtraMessageBox.Show("عذرأ... ليـس لديك الصلاحيـات الازمـة!", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If

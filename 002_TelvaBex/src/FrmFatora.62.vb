@@ -406,7 +406,7 @@ Partial Public Class FrmFatora
             ' lacks Edit permission.
             If FormType_Number = 14 AndAlso OBJ.ToDec(FatoraID.Text) <> 0 Then
                 If OBJ.ToDec(Del.Text) = 1 Then Return True
-                If Not VelratoPermissionEvaluator.CanExecuteDocument(14, "Edit", True) Then Return True
+                If Not SilaPermissionEvaluator.CanExecuteDocument(14, "Edit", True) Then Return True
             End If
             Return False
         End Function

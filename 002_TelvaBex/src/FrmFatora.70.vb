@@ -309,7 +309,7 @@ Partial Public Class FrmFatora
         Dim available As Boolean = (FormType_Number = 1 OrElse FormType_Number = 3 OrElse FormType_Number = 5) _
             AndAlso DocumentType_Sheet > 0 _
             AndAlso VelratoModuleAccessService.ScopeAvailable("Hospital") _
-            AndAlso VelratoPermissionEvaluator.Evaluate("hospital.admission.access", False).ExecuteAllowed _
+            AndAlso SilaPermissionEvaluator.Evaluate("hospital.admission.access", False).ExecuteAllowed _
             AndAlso InvoiceAdmissionLinkTableExists(MedicalClinicalSql.ConnectionString())
         ' The picker is shown only when the link table exists. Otherwise it is hidden and nothing
         ' is loaded.

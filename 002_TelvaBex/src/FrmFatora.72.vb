@@ -259,7 +259,7 @@ Partial Public Class FrmFatora
     End Sub
 
     Private Sub BtnUndoConversion_Click(sender As Object, e As EventArgs) Handles BtnUndoConversion.Click
-        If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseAction(Me) Then Return
+        If SilaBranchMode.IsBranchDatabase AndAlso SilaBranchMode.RefuseAction(Me) Then Return
         If Not IsProformaBook() OrElse OBJ.ToDec(FatoraID.Text, Nothing) <= 0 OrElse OBJ.ToDec(Del.Text, Nothing) <> 2 Then Return
         If Not ProformaUndoAllowed() Then
             DevExpress.XtraEditors.XtraMessageBox.Show(Me, "لا تتوفر صلاحية تعديل هذا المستند.", "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -299,8 +299,8 @@ Partial Public Class FrmFatora
         ' A User value of 0 is always allowed. Anyone else needs either the Cancel right or the
         ' edit right for this form type.
         Return CBool(OBJ.ToDec(User, Nothing) = 0 OrElse
-                     VelratoPermissionEvaluator.CanExecuteDocument(CLng(FormType_Number), "Cancel", False) OrElse
-                     VelratoPermissionEvaluator.CanExecuteDocument(CLng(FormType_Number),
+                     SilaPermissionEvaluator.CanExecuteDocument(CLng(FormType_Number), "Cancel", False) OrElse
+                     SilaPermissionEvaluator.CanExecuteDocument(CLng(FormType_Number),
                          VelratoDocumentStateAction.EditActionFor(False, 0L), False))
     End Function
 

@@ -381,7 +381,7 @@ Partial Public Class FrmFatora
                 ShowBadge(OrderWfStateBadge, If(isApproved, "مرتبط بأمر", "مرتبط بأمر (معلّق)"), Color.Empty)
                 ' Shown if at least one source is accessible. The text and tooltip still use all
                 ' sources, starting with the first.
-                BtnOrderWfSource.Visible = snapshot.SourceDocuments.Any(Function(item) VelratoPermissionEvaluator.CanExecuteDocument(item.BookType, "Access", True))
+                BtnOrderWfSource.Visible = snapshot.SourceDocuments.Any(Function(item) SilaPermissionEvaluator.CanExecuteDocument(item.BookType, "Access", True))
                 If BtnOrderWfSource.Visible Then
                     Dim sourceDoc = snapshot.SourceDocuments(0)
                     ' An empty DocumentNo falls back to FatoraID, formatted culture-independently.

@@ -49,7 +49,7 @@ End Sub
 Private Async Function PrepareMarbleDraftAsync() As Task(Of Boolean)
     ' A DocumentWait value of 1 is already editable and needs no reopening.
     If OBJ.ToDec(DocumentWait.Text, Nothing) = 1D Then Return True
-    If Not VelratoPermissionEvaluator.CanExecuteDocument(FormType_Number, "Edit", False) Then Return False
+    If Not SilaPermissionEvaluator.CanExecuteDocument(FormType_Number, "Edit", False) Then Return False
     Dim connectionString As String = OBJ.SQLconn.ConnectionString,
         invoiceId As Long = OBJ.ToDec(FatoraID.Text, Nothing),
         sheetId As Long = CType(DocumentType_Sheet, Long),

@@ -204,7 +204,7 @@ Partial Public Class FrmFinancialVoucher
             _costLicensed = False
         End Try
         Try
-            _canCreateBook = VelratoPermissionEvaluator.CanExecuteLegacyField("BarSheet", False)
+            _canCreateBook = SilaPermissionEvaluator.CanExecuteLegacyField("BarSheet", False)
         Catch ex As Exception
             _canCreateBook = False
         End Try
@@ -436,7 +436,7 @@ Partial Public Class FrmFinancialVoucher
         HeaderLabel.Text = If(hasBook, "سند مالي — " & SelectedSheetName(), "سند مالي")
         QaidNumberEditor.EditValue = If(_qaidId > 0, CObj(_qaidId), Nothing)
         QaidLink.Text = "فتح القيد"
-        QaidLink.Enabled = _qaidId > 0 AndAlso VelratoPermissionEvaluator.CanExecuteLegacyField("BarQaidMaly", False)
+        QaidLink.Enabled = _qaidId > 0 AndAlso SilaPermissionEvaluator.CanExecuteLegacyField("BarQaidMaly", False)
         LinesView.OptionsBehavior.Editable = editable
         ' The trailing blank entry line exists only while the document can be edited.
         If editable Then

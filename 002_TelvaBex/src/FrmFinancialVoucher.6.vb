@@ -379,7 +379,7 @@ Partial Public Class FrmFinancialVoucher
            Not String.Equals(target.ActionType, "financialtxn", StringComparison.OrdinalIgnoreCase) OrElse
            _txnId <= 0 OrElse _txnId <> target.SourceID OrElse SelectedSheetId() <> target.SheetID Then Return
         Try
-            If VelratoReminderService.MarkRead(ConnectionString, target) Then
+            If SilaReminderService.MarkRead(ConnectionString, target) Then
                 _reminderReadRecorded = True
                 RaiseEvent ReminderReadAcknowledged(target)
             End If

@@ -252,7 +252,7 @@ Partial Public Class FrmFinancialVoucher
     Private Sub OpenLinkedJournal(sender As Object, e As DevExpress.Utils.HyperlinkClickEventArgs) _
         Handles QaidLink.HyperlinkClick
         If _qaidId <= 0 Then Return
-        If Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarQaidMaly", True) Then Return
+        If Not SilaPermissionEvaluator.CanExecuteLegacyField("BarQaidMaly", True) Then Return
         Using qayid As New FrmQaidMaly
             qayid.SelectedQaidID = _qaidId
             qayid.FormType_Number = 11

@@ -88,7 +88,7 @@ Partial Public Class FrmGarmetraAmal
         End If
         ' Permissions are revalidated before the context is built, so the evaluation below uses
         ' current rights.
-        VelratoPermissionEvaluator.RevalidateLive()
+        SilaPermissionEvaluator.RevalidateLive()
         ' The branch condition is appended to the read, so an order outside the current branch
         ' scope returns no row and fails the single-row check.
         Using rows As System.Data.DataTable = VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection(SilaWorkOrderEditRecordContext.BuildReadQuery(orderID) & VelratoBranchScope.DocumentCondition("a.BranchID"), 30, source, Nothing)
@@ -97,7 +97,7 @@ Partial Public Class FrmGarmetraAmal
             If rows Is Nothing OrElse rows.Rows.Count <> 1 OrElse CLng(OBJ.ToDec(rows.Rows(0)("TreeID"), Nothing)) <> tree Then Return False
             Dim context As VelratoPermissionContext = Nothing
             If Not SilaWorkOrderEditRecordContext.TryCreate(rows.Rows(0), orderID, context) Then Return False
-            Return VelratoPermissionEvaluator.Evaluate("workorders.order.print", context, False).ExecuteAllowed AndAlso IsWorkOrderEditFrameCurrent(orderID, source, actor, scopeIdentity) AndAlso inputStamp = WorkOrderPrintInputStamp()
+            Return SilaPermissionEvaluator.Evaluate("workorders.order.print", context, False).ExecuteAllowed AndAlso IsWorkOrderEditFrameCurrent(orderID, source, actor, scopeIdentity) AndAlso inputStamp = WorkOrderPrintInputStamp()
         End Using
     End Function
 

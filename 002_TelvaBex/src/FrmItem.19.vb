@@ -201,7 +201,7 @@ Partial Public Class FrmItem
             canShowCatalog = OBJ IsNot Nothing AndAlso
                 OBJ.SQLconn IsNot Nothing AndAlso
                 SilaMarbleRuntime.IsEnabled(OBJ.SQLconn.ConnectionString) AndAlso
-                VelratoPermissionEvaluator.CanExecuteLegacyField("BarItem", False)
+                SilaPermissionEvaluator.CanExecuteLegacyField("BarItem", False)
         Catch
             canShowCatalog = False
         End Try

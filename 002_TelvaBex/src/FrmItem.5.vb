@@ -73,7 +73,7 @@ Partial Public Class FrmItem
             _itemFilterClassifications = New List(Of VelratoItemFilterClassificationLookup)()
             ' Branch databases may refuse new groups. RefuseNewItemGroup is passed the form and
             ' decides for itself.
-            If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseNewItemGroup(Me) Then
+            If SilaBranchMode.IsBranchDatabase AndAlso SilaBranchMode.RefuseNewItemGroup(Me) Then
                 ItemFilterGroupName.Select()
                 Return False
             End If
@@ -114,7 +114,7 @@ Partial Public Class FrmItem
 
         ' Reached only when the classification name was not found under the current group.
         ItemFilterClassificationID.Text = ""
-        If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseNewItemGroup(Me) Then
+        If SilaBranchMode.IsBranchDatabase AndAlso SilaBranchMode.RefuseNewItemGroup(Me) Then
             ItemFilterClassificationName.Select()
             Return False
         End If

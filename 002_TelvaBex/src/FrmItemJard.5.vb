@@ -7,14 +7,14 @@ Partial Public Class FrmItemJard
 
         ' The permission action depends on whether this is a new document (FatoraID zero) and on
         ' the DocumentWait value.
-        If Not VelratoPermissionEvaluator.CanExecuteResource("inventory.count", VelratoDocumentStateAction.EditActionFor(OBJ.ToDec(FatoraID.Text) = 0, OBJ.ToDec(DocumentWait.Text)), True) Then
+        If Not SilaPermissionEvaluator.CanExecuteResource("inventory.count", VelratoDocumentStateAction.EditActionFor(OBJ.ToDec(FatoraID.Text) = 0, OBJ.ToDec(DocumentWait.Text)), True) Then
             XtraMessageBox.Show("عذرًا... ليست لديك صلاحية حفظ التسويات الجردية.", "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
 
         ' On a branch database, RefuseSeededDocument can block the save.
-        If VelratoBranchMode.IsBranchDatabase AndAlso
-            VelratoBranchMode.RefuseSeededDocument(Me,
+        If SilaBranchMode.IsBranchDatabase AndAlso
+            SilaBranchMode.RefuseSeededDocument(Me,
                 SilaBranchHeader.Invoice,
                 OBJ.ToDec(FatoraID.Text),
                 CLng(DocumentType_Sheet)) Then Exit Sub

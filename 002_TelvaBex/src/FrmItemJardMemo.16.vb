@@ -59,7 +59,7 @@ Partial Public Class FrmItemJardMemo
         If OBJ.ToDec(SessionID.Text, Nothing) <> 0 AndAlso
            String.Equals(CurrentSessionStatus, "Draft", StringComparison.OrdinalIgnoreCase) AndAlso
            BtnApprove.Visible AndAlso BtnApprove.Enabled AndAlso
-           VelratoPermissionEvaluator.CanExecuteResource("inventory.countmemo", "Approve", True) Then
+           SilaPermissionEvaluator.CanExecuteResource("inventory.countmemo", "Approve", True) Then
             ' اعتماد بدون حجب للـ UI ثم فتح نافذة الطباعة
             Await ApproveCoreAsync()
             ' Printing goes on only if the status really became Approved.
@@ -71,7 +71,7 @@ Partial Public Class FrmItemJardMemo
 
     Private Async Sub PrintMemo(mode As SilaItemJardMemoPrintMode)
         Try
-            If Not VelratoPermissionEvaluator.CanExecuteResource("inventory.countmemo", "Print", True) Then
+            If Not SilaPermissionEvaluator.CanExecuteResource("inventory.countmemo", "Print", True) Then
                 XtraMessageBox.Show("عذرًا... ليست لديك صلاحية طباعة مذكرة الجرد.", "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Return
             End If

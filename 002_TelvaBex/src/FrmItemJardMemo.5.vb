@@ -111,7 +111,7 @@ Partial Public Class FrmItemJardMemo
     Private Sub QueueGridCount(row As DataRow, quantity As Decimal)
         ' Permission is checked before EnsureSession, so a user without create rights never gets
         ' that far. Either refusal rolls the typed value back.
-        If Not VelratoPermissionEvaluator.CanExecuteResource("inventory.countmemo", "Create", True) Then
+        If Not SilaPermissionEvaluator.CanExecuteResource("inventory.countmemo", "Create", True) Then
             XtraMessageBox.Show("عذرًا... ليست لديك صلاحية إنشاء مذكرة جرد.", "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             RestoreRowValue(row)
             Exit Sub

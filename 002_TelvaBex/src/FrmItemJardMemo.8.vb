@@ -169,11 +169,11 @@ Partial Public Class FrmItemJardMemo
             Return True
         End If
         Dim allowed As Boolean = Not UserDr.Table.Columns.Contains("ChDeleteHaraka") OrElse OBJ.ToDec(UserDr("ChDeleteHaraka")) = 1
-        Return VelratoPermissionEvaluator.CanExecuteResource("inventory.countmemo", "Delete", allowed)
+        Return SilaPermissionEvaluator.CanExecuteResource("inventory.countmemo", "Delete", allowed)
     End Function
 
     Private Function CanRunMemoAction(action As String) As Boolean
-        If VelratoPermissionEvaluator.CanExecuteResource("inventory.countmemo", action, True) Then
+        If SilaPermissionEvaluator.CanExecuteResource("inventory.countmemo", action, True) Then
             Return True
         End If
         ' Any action other than "Approve" gets the edit wording in the message.

@@ -42,12 +42,12 @@ Partial Public Class FrmLogin
 
             ' The branch server is checked before anything is cleared or hidden, so a refusal
             ' leaves the form as it was.
-            If Not VelratoBranchMode.RecheckAtSignIn(OBJ.SQLconn.ConnectionString) Then
+            If Not SilaBranchMode.RecheckAtSignIn(OBJ.SQLconn.ConnectionString) Then
                 VelratoOfflineDialogs.NoticeOne(Me, "خادم الفرع", "خادم الفرع يُحدَّث الآن من الشركة؛ انتظر بضع دقائق ثم ادخل من جديد.", VelratoOfflineDialogs.DialogIcon.Information)
                 UserPass.Select()
                 Exit Sub
             End If
-            If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseOlderProgram(Me, TelvaBexVersion) Then
+            If SilaBranchMode.IsBranchDatabase AndAlso SilaBranchMode.RefuseOlderProgram(Me, TelvaBexVersion) Then
                 UserPass.Select()
                 Exit Sub
             End If
@@ -108,8 +108,8 @@ Partial Public Class FrmLogin
                 End If
 
                 If MigrationResult.Status = SilaItemMasterMigrationStartupStatus.Succeeded AndAlso
-                   VelratoBranchMode.IsBranchDatabase Then
-                    VelratoBranchMode.RecordProgramUpgrade(
+                   SilaBranchMode.IsBranchDatabase Then
+                    SilaBranchMode.RecordProgramUpgrade(
                         OBJ.SQLconn.ConnectionString,
                         TelvaBexVersion)
                 End If
@@ -126,16 +126,16 @@ Partial Public Class FrmLogin
                 VelratoReadOnlyDataLoader.PrefetchCachedTables(LoginPrefetchEntries(), 30)
                 ' Runs after the prefetch, using a query that looks for the TblVelratoBranchServer
                 ' table, to confirm this branch database can be used now.
-                If Not VelratoBranchMode.ReadAtSignIn(LoadLoginDataTable("SELECT OBJECT_ID(N'dbo.TblVelratoBranchServer', N'U') AS VelratoBranchServerTable",
+                If Not SilaBranchMode.ReadAtSignIn(LoadLoginDataTable("SELECT OBJECT_ID(N'dbo.TblVelratoBranchServer', N'U') AS VelratoBranchServerTable",
                                                                       "Login.BranchServer", False),
                                                    OBJ.SQLconn.ConnectionString) Then
                     RestoreAtomicLoginAfterFailure()
                     VelratoOfflineDialogs.NoticeOne(Me, "خادم الفرع", "خادم الفرع يُحدَّث الآن من الشركة؛ انتظر بضع دقائق ثم ادخل من جديد.", VelratoOfflineDialogs.DialogIcon.Information)
                     Exit Sub
                 End If
-                If VelratoBranchMode.IsBranchDatabase AndAlso
+                If SilaBranchMode.IsBranchDatabase AndAlso
                    Not VelratoStartupDatabaseVersionPolicy.HasPendingNotice Then
-                    VelratoBranchMode.OfferUpdateAtSignIn(Me, TelvaBexVersion)
+                    SilaBranchMode.OfferUpdateAtSignIn(Me, TelvaBexVersion)
                 End If
                 Tree_Setting()
 
@@ -278,18 +278,18 @@ Partial Public Class FrmLogin
 
             ' A main database links this computer to a branch in the background. A branch database
             ' without an active local copy runs the return step in the background instead.
-            If Not VelratoBranchMode.IsBranchDatabase Then _
+            If Not SilaBranchMode.IsBranchDatabase Then _
                VelratoBranchPcLink.AdoptInBackground(
                   OBJ.SQLconn.ConnectionString,
                   Convert.ToString(DataBaseName,
                                    System.Globalization.CultureInfo.InvariantCulture),
                   OBJ.ToDec(User),
                   CurrentBranchID)
-            If VelratoBranchMode.IsBranchDatabase AndAlso
+            If SilaBranchMode.IsBranchDatabase AndAlso
                Not VelratoConnectionSettings.LocalCopyActive Then _
                VelratoBranchMigration.PcReturnInBackground(OBJ.SQLconn.ConnectionString)
 
-            If Not VelratoBranchMode.IsBranchDatabase Then _
+            If Not SilaBranchMode.IsBranchDatabase Then _
                SilaOfflineDesk.RefreshAfterOnlineLogin(
                   OBJ.ToDec(User),
                   UserCaption,

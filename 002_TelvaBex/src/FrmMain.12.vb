@@ -134,8 +134,8 @@ Partial Public Class FrmMain
     Private Sub ShowWorkspaceAwareForm(frm As Form, ownerForm As Form)
         If frm Is Nothing OrElse frm.IsDisposed Then Return
         ' A refused screen is disposed here and never shown.
-        If VelratoBranchMode.IsBranchDatabase Then
-            If VelratoBranchMode.RefuseScreen(frm, Me) Then
+        If SilaBranchMode.IsBranchDatabase Then
+            If SilaBranchMode.RefuseScreen(frm, Me) Then
                 frm.Dispose()
                 Return
             End If
@@ -279,7 +279,7 @@ Partial Public Class FrmMain
             Return ReportStudioCommandAvailable()
         End If
 
-        Return VelratoPermissionEvaluator.EvaluateLegacyPermission(commandName, True).ExecuteAllowed
+        Return SilaPermissionEvaluator.EvaluateLegacyPermission(commandName, True).ExecuteAllowed
     End Function
 
     ''' <summary>

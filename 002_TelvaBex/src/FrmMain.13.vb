@@ -505,7 +505,7 @@ Partial Public Class FrmMain
             End If
         End If
 
-        Dim commandAccess = VelratoPermissionEvaluator.EvaluateLegacyPermission(route.SourceCommandName, True)
+        Dim commandAccess = SilaPermissionEvaluator.EvaluateLegacyPermission(route.SourceCommandName, True)
         If Not commandAccess.ExecuteAllowed Then Return Nothing
 
         ' Falls back to the raw module key when the module cannot be resolved.

@@ -174,7 +174,7 @@ Partial Public Class FrmMain
 
         ' Nothing is returned when execution is not permitted. Callers treat Nothing as a denial
         ' or as no action.
-        Dim permission As VelratoPermissionDecision = VelratoPermissionEvaluator.EvaluateLegacyPermission(sourceItem.Name, True)
+        Dim permission As VelratoPermissionDecision = SilaPermissionEvaluator.EvaluateLegacyPermission(sourceItem.Name, True)
         If Not permission.ExecuteAllowed Then
             Return Nothing
         End If

@@ -100,7 +100,7 @@ Partial Public Class FrmMain
         ' clears it.
         Dim session As String = Nothing
         If AuthenticatedSessionInitialized AndAlso Not VelratoConnectionSettings.LocalCopyActive AndAlso
-            Not VelratoBranchMode.IsBranchDatabase AndAlso OBJ IsNot Nothing AndAlso OBJ.SQLconn IsNot Nothing AndAlso
+            Not SilaBranchMode.IsBranchDatabase AndAlso OBJ IsNot Nothing AndAlso OBJ.SQLconn IsNot Nothing AndAlso
             VelratoBranchProfileStore.HasAny() AndAlso VelratoBranchProfileStore.TryLoad(BranchCompanyKey()) IsNot Nothing Then
 
             session = OBJ.SQLconn.ConnectionString
@@ -268,8 +268,8 @@ Partial Public Class FrmMain
         Dim shraConsume As Boolean
         Dim payStore As Boolean
         Try
-            fulfilAllowed = VelratoPermissionEvaluator.CanExecuteDocument(15L, "Access", True) _
-                OrElse VelratoPermissionEvaluator.CanExecuteDocument(16L, "Access", True)
+            fulfilAllowed = SilaPermissionEvaluator.CanExecuteDocument(15L, "Access", True) _
+                OrElse SilaPermissionEvaluator.CanExecuteDocument(16L, "Access", True)
             shraConsume = OrderQueueBillAllowed(18)
             payStore = OrderQueueBillAllowed(17)
         Catch
@@ -307,7 +307,7 @@ Partial Public Class FrmMain
     Private Sub OpenOrderAnalytics(Of TForm As {Form, New})(permissionName As String)
         If Not VelratoOrderWorkflowSettings.IsSideEnabled(True, Nothing) Then Exit Sub
         If Not PermissionLicenseAllowed(permissionName, True) Then Exit Sub
-        If Not VelratoPermissionEvaluator.CanExecuteLegacyField(permissionName, False) Then
+        If Not SilaPermissionEvaluator.CanExecuteLegacyField(permissionName, False) Then
             XtraMessageBox.Show("عذراً... ليس لديك الصلاحيات اللازمة", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
@@ -383,8 +383,8 @@ Partial Public Class FrmMain
             Case "BarOrderQueueFulfil"
                 Dim fulfilAllowed As Boolean
                 Try
-                    fulfilAllowed = VelratoPermissionEvaluator.CanExecuteDocument(15L, "Access", True) _
-                        OrElse VelratoPermissionEvaluator.CanExecuteDocument(16L, "Access", True)
+                    fulfilAllowed = SilaPermissionEvaluator.CanExecuteDocument(15L, "Access", True) _
+                        OrElse SilaPermissionEvaluator.CanExecuteDocument(16L, "Access", True)
                 Catch
                     fulfilAllowed = False
                 End Try
@@ -445,7 +445,7 @@ Partial Public Class FrmMain
     Private Shared Function OrderProductionTrackingAllowed() As Boolean
         Try
             Return SilaOrderWorkflowHost.CanExecute("workorders.reports.access") OrElse
-                VelratoPermissionEvaluator.CanExecuteDocument(17L, "Access", True)
+                SilaPermissionEvaluator.CanExecuteDocument(17L, "Access", True)
         Catch
             Return False
         End Try
@@ -474,7 +474,7 @@ Partial Public Class FrmMain
             ' A type of 0 or less means no produce target book exists, so the code falls back to
             ' the general production permission.
             If workOrderType > 0 AndAlso
-                VelratoPermissionEvaluator.CanExecuteDocument(workOrderType, "Create", True) Then
+                SilaPermissionEvaluator.CanExecuteDocument(workOrderType, "Create", True) Then
                 Dim workorderAdmission = SilaOrderWorkflowHost.PermissionKey(workOrderType, "fromorder")
                 ' An empty key means this book needs no "fromorder" permission.
                 If workorderAdmission = String.Empty OrElse SilaOrderWorkflowHost.CanExecute(workorderAdmission) Then

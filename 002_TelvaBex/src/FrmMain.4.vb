@@ -25,7 +25,7 @@ Partial Class FrmMain
         Dim billBookType = VelratoOrderDocumentFactory.TargetBookType(
             orderBookType,
             SilaDocumentLinkKind.Bill)
-        If billBookType <= 0 OrElse Not VelratoPermissionEvaluator.CanExecuteDocument(billBookType, "Create", True) Then
+        If billBookType <= 0 OrElse Not SilaPermissionEvaluator.CanExecuteDocument(billBookType, "Create", True) Then
             Return False
         End If
 
@@ -57,7 +57,7 @@ Partial Class FrmMain
             marbleRuntimeEnabled = False
         End Try
 
-        Dim catalogAllowed = marbleRuntimeEnabled AndAlso VelratoPermissionEvaluator.CanExecuteLegacyField("BarItem", False)
+        Dim catalogAllowed = marbleRuntimeEnabled AndAlso SilaPermissionEvaluator.CanExecuteLegacyField("BarItem", False)
         Dim workerStatementAllowed = marbleRuntimeEnabled AndAlso SilaMarbleRuntime.CanViewWages()
         Dim settingsAllowed = marbleRuntimeEnabled AndAlso SilaMarbleTools.AllowSettingsManagement()
 

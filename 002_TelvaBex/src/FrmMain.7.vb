@@ -55,7 +55,7 @@ Partial Public Class FrmMain
         ' The version joins session cache key, invalidation stamp and permission identity, e.g.
         ' "S1|7|u42"; a change in any part forces a new snapshot.
         Dim authorizationVersion = VelratoSessionContext.Current.CacheKey & "|" &
-            CStr(VelratoPermissionEvaluator.InvalidationStamp) & "|" &
+            CStr(SilaPermissionEvaluator.InvalidationStamp) & "|" &
             VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity()
         Dim cached As New KeyValuePair(Of String, SilaWorkspaceAuthorizationSnapshot)
         ' A hit also needs the memo's snapshot to still be the object on the module. After

@@ -18,7 +18,7 @@ Partial Public Class FrmMezanAlmoraja
 
         ' Permission is checked before any sizing or loading, and the form closes at once when the
         ' trial balance is not allowed.
-        If Not FormAccess(CStr(Tag), False) OrElse Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarMezanAlmoraja", True) Then
+        If Not FormAccess(CStr(Tag), False) OrElse Not SilaPermissionEvaluator.CanExecuteLegacyField("BarMezanAlmoraja", True) Then
             DevExpress.XtraEditors.XtraMessageBox.Show("ليس لديك ترخيص أو صلاحية عرض ميزان المراجعة.", "ميزان المراجعة")
             Close()
             Return
@@ -247,7 +247,7 @@ Partial Public Class FrmMezanAlmoraja
         For Each button As SimpleButton In New SimpleButton() {BtnPreview, BtnPrint, BtnPdf, BtnExcel}
             button.Enabled = hasRows
         Next
-        BtnDetails.Visible = _fixtureMode OrElse VelratoPermissionEvaluator.CanExecuteLegacyField("BarTreeHaraka", True)
+        BtnDetails.Visible = _fixtureMode OrElse SilaPermissionEvaluator.CanExecuteLegacyField("BarTreeHaraka", True)
         ' Details need a single account row, which grouped mode does not show.
         BtnDetails.Enabled = hasRows AndAlso CurrentMode() <> VelratoTrialBalanceDisplayMode.Grouped AndAlso BtnDetails.Visible
         BtnClear.Enabled = ready AndAlso Not ChFullLoadedScope.Checked
@@ -280,7 +280,7 @@ Partial Public Class FrmMezanAlmoraja
             End If
             _sessionKey = VelratoSessionContext.Current.CacheKey
             _loadedConnectionString = OBJ.SQLconn.ConnectionString()
-            If Not FormAccess(CStr(Tag)) OrElse Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarMezanAlmoraja") Then
+            If Not FormAccess(CStr(Tag)) OrElse Not SilaPermissionEvaluator.CanExecuteLegacyField("BarMezanAlmoraja") Then
                 ClearResult("لا تتوفر صلاحية الميزان في الجلسة الحالية.") : Close() : Return False
             End If
             ' Returns False even with permission intact, so the caller does not act on filters

@@ -126,7 +126,7 @@ Partial Public Class FrmMezanAlmoraja
     Private Async Sub BtnSearch_Click(sender As Object, e As EventArgs) Handles BtnSearch.Click
         If _busy OrElse _fixtureMode OrElse Not EnsureCurrentSession() OrElse
            Not GlobalVariables.FormAccess(CStr(Me.Tag), False) OrElse
-           Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarMezanAlmoraja", True) Then Exit Sub
+           Not SilaPermissionEvaluator.CanExecuteLegacyField("BarMezanAlmoraja", True) Then Exit Sub
         ' Only the date parts are compared, so a single-day period is valid.
         If FromDate.EditValue Is Nothing OrElse ToDate.EditValue Is Nothing OrElse FromDate.DateTime.Date > ToDate.DateTime.Date Then
             XtraMessageBox.Show("حدد فترة صحيحة للميزان.", "ميزان المراجعة") : Exit Sub
@@ -205,7 +205,7 @@ Partial Public Class FrmMezanAlmoraja
         ' Drill-down needs a current, non-stale snapshot. It stays blocked during a load and after
         ' a failed or mismatched one.
         If _busy OrElse _stale OrElse _snapshot Is Nothing OrElse Not EnsureCurrentSession() Then Exit Sub
-        If Not _fixtureMode AndAlso Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarTreeHaraka", True) Then
+        If Not _fixtureMode AndAlso Not SilaPermissionEvaluator.CanExecuteLegacyField("BarTreeHaraka", True) Then
             XtraMessageBox.Show("ليس لديك صلاحية عرض تفاصيل حركة الحساب.", "ميزان المراجعة")
             Exit Sub
         End If

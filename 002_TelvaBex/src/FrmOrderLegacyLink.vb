@@ -13,7 +13,7 @@ Public Class FrmOrderLegacyLink
         Try
             ' User id 0 is always allowed. Any failure in the check denies access.
             If CLng(OBJ.ToDec(User, Nothing)) = 0 Then Return True
-            Return VelratoPermissionEvaluator.CanExecuteLegacyField("BarSetting", False)
+            Return SilaPermissionEvaluator.CanExecuteLegacyField("BarSetting", False)
         Catch
             Return False
         End Try

@@ -338,7 +338,7 @@ Public Class FrmOrderPricing
 
         Dim connectionString As String = OBJ.SQLconn.ConnectionString
         ' Captured here because the lambda below runs on a worker thread.
-        Dim isBranch As Boolean = VelratoBranchMode.IsBranchDatabase
+        Dim isBranch As Boolean = SilaBranchMode.IsBranchDatabase
         Dim result As VelratoOrderPricingResult = Nothing
         Try
             UseWaitCursor = True

@@ -82,7 +82,7 @@ Partial Public Class FrmOrderProductionTracking
             ' 17 is the same document type used for the order books query and for opening orders.
             Dim targetSheetType As Integer = VelratoOrderDocumentFactory.TargetBookType( _
                 17, SilaDocumentLinkKind.Produce)
-            If targetSheetType > 0 AndAlso VelratoPermissionEvaluator.CanExecuteDocument(targetSheetType, "Create", True) Then
+            If targetSheetType > 0 AndAlso SilaPermissionEvaluator.CanExecuteDocument(targetSheetType, "Create", True) Then
                 Dim orderLinkKey As String = SilaOrderWorkflowHost.PermissionKey(targetSheetType, "fromorder")
                 ' An empty link key means the production type needs no separate from-order
                 ' permission.
@@ -194,7 +194,7 @@ Partial Public Class FrmOrderProductionTracking
     Private Sub OpenFocusedOrder()
         Dim row As DataRow = Me.TrackingView.GetFocusedDataRow()
         If row Is Nothing Then Exit Sub
-        If Not VelratoPermissionEvaluator.CanExecuteDocument(17L, "Access", True) Then
+        If Not SilaPermissionEvaluator.CanExecuteDocument(17L, "Access", True) Then
             XtraMessageBox.Show(Me, "عذرًا... ليست لديك صلاحية فتح أوامر البيع.", "متابعة أوامر البيع والتشغيل", _
                 MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub

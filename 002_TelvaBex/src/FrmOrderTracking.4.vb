@@ -65,7 +65,7 @@ Partial Public Class FrmOrderTracking
         Try
             ' Either permission is enough, and any failure while checking counts as denied.
             Return SilaOrderWorkflowHost.CanExecute("workorders.reports.access") _
-                OrElse VelratoPermissionEvaluator.CanExecuteDocument(17L, "Access", True)
+                OrElse SilaPermissionEvaluator.CanExecuteDocument(17L, "Access", True)
         Catch
             Return False
         End Try
@@ -76,7 +76,7 @@ Partial Public Class FrmOrderTracking
     ''' </summary>
     Private Shared Function Allowed(ByVal securityField As String) As Boolean
         Try
-            Return VelratoPermissionEvaluator.CanExecuteLegacyField(securityField, False)
+            Return SilaPermissionEvaluator.CanExecuteLegacyField(securityField, False)
         Catch
             Return False
         End Try

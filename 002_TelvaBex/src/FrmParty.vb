@@ -241,8 +241,8 @@ Partial Public Class FrmParty
             End If
             Dim permission As String = EntryPermission.Trim()
             If Not VelratoModuleAccessService.ScopeAvailable("AccountCards") OrElse
-               (Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarParty", True) AndAlso
-                (permission = "" OrElse Not VelratoPermissionEvaluator.CanExecuteLegacyField(permission, True))) Then
+               (Not SilaPermissionEvaluator.CanExecuteLegacyField("BarParty", True) AndAlso
+                (permission = "" OrElse Not SilaPermissionEvaluator.CanExecuteLegacyField(permission, True))) Then
                 Throw New UnauthorizedAccessException("عذرًا... ليس لديك ترخيص أو صلاحية «بطاقة الأستاذ المساعد».")
             End If
             _canCustomer = VelratoSubLedgerPickPolicy.CanPickType("BarCustomer")
@@ -469,7 +469,7 @@ Partial Public Class FrmParty
             End If
             ' Editing an existing card needs ChEditHaraka. A new card (id 0) needs no extra
             ' permission here.
-            If _selectedId > 0 AndAlso Not VelratoPermissionEvaluator.CanExecuteLegacyField("ChEditHaraka", False) Then Throw New UnauthorizedAccessException("عذرًا... ليس لديك صلاحية تعديل الحركات.")
+            If _selectedId > 0 AndAlso Not SilaPermissionEvaluator.CanExecuteLegacyField("ChEditHaraka", False) Then Throw New UnauthorizedAccessException("عذرًا... ليس لديك صلاحية تعديل الحركات.")
             ' Commits a contact cell that is still being edited, and the current row, into
             ' _contacts. Without it, the last typed value would be missing from the save.
             ContactsView.CloseEditor() : ContactsView.UpdateCurrentRow()
@@ -523,7 +523,7 @@ Partial Public Class FrmParty
         End If
         If _selectedId = 0 Then StatusLabel.Text = "اختر بطاقة من السجل أولًا." : Return
         Try
-            If Not VelratoPermissionEvaluator.CanExecuteLegacyField("ChDeleteHaraka", False) Then
+            If Not SilaPermissionEvaluator.CanExecuteLegacyField("ChDeleteHaraka", False) Then
                 Throw New UnauthorizedAccessException("عذرًا... ليس لديك صلاحية حذف الحركات.")
             End If
             Dim cardName = PartyName.Text.Trim()
@@ -802,7 +802,7 @@ Partial Public Class FrmParty
         If row Is Nothing Then Return
         Dim treeID As Long = Convert.ToInt64(row("TreeID"), System.Globalization.CultureInfo.InvariantCulture)
         ' Needs BarTreeHaraka, and without it the double-click is ignored.
-        If treeID <= 0 OrElse Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarTreeHaraka", True) Then Return
+        If treeID <= 0 OrElse Not SilaPermissionEvaluator.CanExecuteLegacyField("BarTreeHaraka", True) Then Return
         Using inquiry As New FrmTreeHaraka()
             inquiry.SelectedTreeID = treeID : inquiry.MinimizeBox = False : inquiry.ShowDialog(Me)
         End Using

@@ -252,7 +252,7 @@ Public Class FrmPermissionExplorer
     End Sub
 
     Private Sub BtnRefresh_Click(sender As Object, e As EventArgs) Handles BtnRefresh.Click
-        VelratoPermissionEvaluator.Invalidate()
+        SilaPermissionEvaluator.Invalidate()
         LoadExplanations()
         UpdateEnforcementButtons()
     End Sub

@@ -27,7 +27,7 @@ Partial Public Class FrmProjectAllocation
             If Not SilaProjectService.SchemaReady(Cs()) Then
                 Throw New InvalidOperationException("يلزم تطبيق تحديث قاعدة الشركة لإتاحة المشاريع.")
             End If
-            If Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarProjectAllocation", False) Then
+            If Not SilaPermissionEvaluator.CanExecuteLegacyField("BarProjectAllocation", False) Then
                 Throw New UnauthorizedAccessException("عذرًا... ليس لديك صلاحية «تخصيص المشاريع».")
             End If
         Catch ex As Exception
@@ -168,7 +168,7 @@ Partial Public Class FrmProjectAllocation
             Cursor = Cursors.WaitCursor
             ' Permission is checked again at write time, so the update does not rely on the check
             ' made when the form loaded.
-            If Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarProjectAllocation", False) Then
+            If Not SilaPermissionEvaluator.CanExecuteLegacyField("BarProjectAllocation", False) Then
                 Throw New UnauthorizedAccessException("عذرًا... ليس لديك صلاحية «تخصيص المشاريع».")
             End If
 

@@ -120,7 +120,7 @@ Public Class FrmProjectHaraka
             If Not SilaProjectService.SchemaReady(Cs()) Then
                 Throw New InvalidOperationException("يلزم تطبيق تحديث قاعدة الشركة لإتاحة المشاريع.")
             End If
-            If Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarProjectHaraka") Then
+            If Not SilaPermissionEvaluator.CanExecuteLegacyField("BarProjectHaraka") Then
                 Throw New UnauthorizedAccessException("عذرًا... ليس لديك صلاحية «حركة المشاريع».")
             End If
 

@@ -194,7 +194,7 @@ Partial Public Class FrmQaidMaly
             AndAlso BtnQaidDon.Enabled _
             AndAlso Not DonDocumentLable.Visible _
             AndAlso Not QaidIsSourceLinkedDocument() _
-            AndAlso VelratoPermissionEvaluator.CanExecuteResource("accounting.journal", "Approve", True)
+            AndAlso SilaPermissionEvaluator.CanExecuteResource("accounting.journal", "Approve", True)
         ' Passing Nothing as e skips the posting confirmation prompt in BtnQaidDon_Click.
         If canApproveBeforePrint Then
             BtnQaidDon_Click(BtnQaidDon, Nothing)
@@ -298,12 +298,12 @@ contin:
 
         ' Branch-database checks run before the zero-ID check and may refuse seeded or answered
         ' journal documents.
-        If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseSeededDocument(Me, SilaBranchHeader.Journal, OBJ.ToDec(QaidID.Text, Nothing), 0, True) Then Exit Sub
-        If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseAnsweredDocument(Me, SilaBranchHeader.Journal, OBJ.ToDec(QaidID.Text, Nothing), 0, True) Then Exit Sub
+        If SilaBranchMode.IsBranchDatabase AndAlso SilaBranchMode.RefuseSeededDocument(Me, SilaBranchHeader.Journal, OBJ.ToDec(QaidID.Text, Nothing), 0, True) Then Exit Sub
+        If SilaBranchMode.IsBranchDatabase AndAlso SilaBranchMode.RefuseAnsweredDocument(Me, SilaBranchHeader.Journal, OBJ.ToDec(QaidID.Text, Nothing), 0, True) Then Exit Sub
 
         'Delete Qaid
         If OBJ.ToDec(QaidID.Text, Nothing) = 0 Then Exit Sub
-        If Not VelratoPermissionEvaluator.CanExecuteResource("accounting.journal", "Delete", True) Then
+        If Not SilaPermissionEvaluator.CanExecuteResource("accounting.journal", "Delete", True) Then
             XtraMessageBox.Show("عذرًا... ليست لديك صلاحية حذف القيد المالي.", "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
         End If

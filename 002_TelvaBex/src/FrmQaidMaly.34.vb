@@ -58,7 +58,7 @@ Partial Public Class FrmQaidMaly
             ' A failed or throwing MarkRead leaves the flag false, so a later call can try again.
             ' The exception is swallowed so the journal stays open.
             Try
-                If VelratoReminderService.MarkRead(OBJ.SQLconn.ConnectionString, reminder) Then
+                If SilaReminderService.MarkRead(OBJ.SQLconn.ConnectionString, reminder) Then
                     _qaidReminderReadRecorded = True
                     RaiseEvent ReminderReadAcknowledged(reminder)
                 End If
@@ -325,7 +325,7 @@ Partial Public Class FrmQaidMaly
                     End Try
                 End Using
             End If
-        ElseIf VelratoPermissionEvaluator.Evaluate("accounting.accounts.access", False).ExecuteAllowed AndAlso VelratoPermissionEvaluator.Evaluate("inventory.balance.access", False).ExecuteAllowed Then
+        ElseIf SilaPermissionEvaluator.Evaluate("accounting.accounts.access", False).ExecuteAllowed AndAlso SilaPermissionEvaluator.Evaluate("inventory.balance.access", False).ExecuteAllowed Then
             Try
                 Dim source As String = OBJ.SQLconn.ConnectionString
                 Dim snapshot As DataSet

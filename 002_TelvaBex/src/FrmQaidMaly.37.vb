@@ -276,7 +276,7 @@ Partial Public Class FrmQaidMaly
         ' permission.
         If OBJ.ToDec(User) = 0 Then Return True
         If UserDr Is Nothing Then Return False
-        Return VelratoPermissionEvaluator.CanExecuteResource("accounting.journal", "EditDraft", True)
+        Return SilaPermissionEvaluator.CanExecuteResource("accounting.journal", "EditDraft", True)
     End Function
 
     Private Sub QaidRememberHeaderIdentity(ByVal qaidIDValue As Long, ByVal documentTypeValue As Long, ByVal documentIDValue As Long)

@@ -39,8 +39,8 @@ Partial Public Class FrmQaidMaly
             isClosedDocument,
             QaidUserCanEditMovement())
         Dim branchCalmNote As String =
-            If(VelratoBranchMode.IsBranchDatabase,
-               VelratoBranchMode.SeededNote(SilaBranchHeader.Journal, TelvaBexModule.OBJ.ToDec(QaidID.Text, Nothing), 0),
+            If(SilaBranchMode.IsBranchDatabase,
+               SilaBranchMode.SeededNote(SilaBranchHeader.Journal, TelvaBexModule.OBJ.ToDec(QaidID.Text, Nothing), 0),
                String.Empty)
 
         ' On a branch database a non-empty seeded note forces read-only, whatever mode the

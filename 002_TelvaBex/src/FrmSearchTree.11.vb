@@ -8,7 +8,7 @@ Partial Public Class FrmSearchTree
         If Not SearchCompanyUnchanged() Then
             Exit Sub
         End If
-        If Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarSubLedgerSetup", False) Then
+        If Not SilaPermissionEvaluator.CanExecuteLegacyField("BarSubLedgerSetup", False) Then
             Exit Sub
         End If
         Using frm As New FrmSubLedgerSetup

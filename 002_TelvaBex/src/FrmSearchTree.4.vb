@@ -109,10 +109,10 @@ Partial Public Class FrmSearchTree
         ' With _buildPermissionMemo set, the first answer is cached in _buildShowAll and reused;
         ' otherwise the permission is re-evaluated on every call.
         If _buildPermissionMemo Then
-            If Not _buildShowAll.HasValue Then _buildShowAll = VelratoPermissionEvaluator.CanExecuteLegacyField("ShowAllTree", UserDr Is Nothing)
+            If Not _buildShowAll.HasValue Then _buildShowAll = SilaPermissionEvaluator.CanExecuteLegacyField("ShowAllTree", UserDr Is Nothing)
             Return _buildShowAll.Value
         End If
-        Return VelratoPermissionEvaluator.CanExecuteLegacyField("ShowAllTree", UserDr Is Nothing)
+        Return SilaPermissionEvaluator.CanExecuteLegacyField("ShowAllTree", UserDr Is Nothing)
     End Function
 
     Private Function IsAllAccountsScope() As Boolean
@@ -123,10 +123,10 @@ Partial Public Class FrmSearchTree
 
     Private Function CanViewHiddenAccounts() As Boolean
         If _buildPermissionMemo Then
-            If Not _buildShowHidden.HasValue Then _buildShowHidden = VelratoPermissionEvaluator.CanExecuteLegacyField("ShowHideTree", UserDr Is Nothing)
+            If Not _buildShowHidden.HasValue Then _buildShowHidden = SilaPermissionEvaluator.CanExecuteLegacyField("ShowHideTree", UserDr Is Nothing)
             Return _buildShowHidden.Value
         End If
-        Return VelratoPermissionEvaluator.CanExecuteLegacyField("ShowHideTree", UserDr Is Nothing)
+        Return SilaPermissionEvaluator.CanExecuteLegacyField("ShowHideTree", UserDr Is Nothing)
     End Function
 
     ''' <summary>
@@ -171,8 +171,8 @@ Partial Public Class FrmSearchTree
         UpdateAccountScopeButton()
         Dim manageable As Boolean = _subLedgerScope IsNot Nothing AndAlso _subLedgerScope.Enabled AndAlso
             (_subLedgerScope.ImplicitControlIds.Count > 0 OrElse (_subLedgerScope.Controls.Count = 0 AndAlso _subLedgerScope.DeniedTypes.Count = 0))
-        LinkSubLedgerSetup.Visible = manageable AndAlso VelratoPermissionEvaluator.CanExecuteLegacyField("BarSubLedgerSetup", False)
-        If AllowParties AndAlso Not FinancialAccountsOnly Then BtnAddTreeName.Enabled = VelratoPermissionEvaluator.CanExecuteLegacyField("BarParty", False) OrElse CanAddPickerPartyByTypeHint()
+        LinkSubLedgerSetup.Visible = manageable AndAlso SilaPermissionEvaluator.CanExecuteLegacyField("BarSubLedgerSetup", False)
+        If AllowParties AndAlso Not FinancialAccountsOnly Then BtnAddTreeName.Enabled = SilaPermissionEvaluator.CanExecuteLegacyField("BarParty", False) OrElse CanAddPickerPartyByTypeHint()
         BtnAddTreeName.ToolTip = If(AllowParties AndAlso Not FinancialAccountsOnly AndAlso VelratoPartyLinkService.Active(), "إضافة بطاقة الأستاذ المساعد (F2)", "إضافة حسـاب (F2)")
         If _scopeChartGroups Then
             SubLedgerHint.Text = "اختر مجموعة لتصفية البحث. الحسابات الظاهرة حسب نطاق الشاشة وصلاحياتك."

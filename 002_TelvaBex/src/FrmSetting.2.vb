@@ -357,7 +357,7 @@ Partial Public Class FrmSetting
         LoadOfflineStatusLine()
     End Sub
     Private Shared Function CloudMailboxShown() As Boolean
-        Return Not SilaCloudRuntime.IsOnline AndAlso Not VelratoBranchMode.IsBranchDatabase
+        Return Not SilaCloudRuntime.IsOnline AndAlso Not SilaBranchMode.IsBranchDatabase
     End Function
     Private Sub RefreshCloudMailboxSetting(editable As Boolean)
         Dim shown = CloudMailboxShown()

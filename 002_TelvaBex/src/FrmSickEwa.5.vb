@@ -14,7 +14,7 @@ Partial Public Class FrmSickEwa
                 ' An empty EnterNo means a new file, which needs Create rights; otherwise Edit
                 ' rights are needed. With no UserDr loaded, both checks are skipped.
                 If EnterNo.Text.Trim = "" Then
-                    If Not VelratoPermissionEvaluator.CanExecuteResource(
+                    If Not SilaPermissionEvaluator.CanExecuteResource(
                         "hospital.admission", "Create",
                         OBJ.ToDec(UserDr("BarHospitalFileEnter")) <> 0) Then
                         XtraMessageBox.Show("عذرًا... ليست لديك صلاحية إنشاء هذا المستند.",
@@ -22,7 +22,7 @@ Partial Public Class FrmSickEwa
                         Return
                     End If
                 Else
-                    If Not VelratoPermissionEvaluator.CanExecuteResource(
+                    If Not SilaPermissionEvaluator.CanExecuteResource(
                         "hospital.admission", "Edit",
                         OBJ.ToDec(UserDr("BarHospitalFileEnter")) <> 0) Then
                         XtraMessageBox.Show("عذرًا... ليست لديك صلاحية تعديل هذا المستند.",
@@ -185,7 +185,7 @@ Partial Public Class FrmSickEwa
             If OBJ.ToDec(EnterNo.Text) = 0 Then Exit Sub
             'صلاحيات المستند
             If Not IsNothing(UserDr) Then
-                If Not VelratoPermissionEvaluator.CanExecuteResource(
+                If Not SilaPermissionEvaluator.CanExecuteResource(
                     "hospital.admission", "Delete",
                     OBJ.ToDec(UserDr("BarHospitalFileEnter")) <> 0) Then
                     XtraMessageBox.Show("عذرًا... ليست لديك صلاحية حذف هذا المستند.",

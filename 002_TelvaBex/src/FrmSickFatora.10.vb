@@ -121,7 +121,7 @@ Partial Public Class FrmSickFatora
 
         ' User 0 skips the permission check. Other users need the "hospital.invoice" Delete right,
         ' with the ChDeleteFat column of UserDr passed to that check.
-        If User <> 0 AndAlso Not VelratoPermissionEvaluator.CanExecuteResource("hospital.invoice", "Delete", (OBJ.ToDec(UserDr("ChDeleteFat")) <> 0)) Then
+        If User <> 0 AndAlso Not SilaPermissionEvaluator.CanExecuteResource("hospital.invoice", "Delete", (OBJ.ToDec(UserDr("ChDeleteFat")) <> 0)) Then
             ' When called with e = Nothing, a missing right stops the delete silently, without a
             ' message.
             If Not IsNothing(e) Then

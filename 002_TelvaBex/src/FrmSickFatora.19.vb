@@ -271,7 +271,7 @@ Partial Public Class FrmSickFatora
         If MedicalOrderMode OrElse MedicalFinancialVisibility.IsDoctorUser Then Return False
         ' The permission check is skipped when User is 0. The last argument is whether
         ' BarHospitalKhedma is nonzero.
-        If Not CDbl(User) = 0 AndAlso Not VelratoPermissionEvaluator.CanExecuteResource(
+        If Not CDbl(User) = 0 AndAlso Not SilaPermissionEvaluator.CanExecuteResource(
             "hospital.invoice",
             "Print",
             OBJ.ToDec(UserDr("BarHospitalKhedma")) <> 0) Then

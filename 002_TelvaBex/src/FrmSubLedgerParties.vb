@@ -36,7 +36,7 @@ Public Class FrmSubLedgerParties
             ' شاشة تشغيلية: تحتاج ترخيص شاشة الحسابات وصلاحية تنفيذ الحد؛ ولا تبدأ
             ' بلا حسابات إجمالية مفعّلة للشركة ومسموحًا لها بنوع حسابات تحليلية.
             If Not VelratoModuleAccessService.ScopeAvailable("AccountCards") _
-                OrElse Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarSubLedgerParties", True) Then
+                OrElse Not SilaPermissionEvaluator.CanExecuteLegacyField("BarSubLedgerParties", True) Then
                 Throw New UnauthorizedAccessException("ليس لديك ترخيص أو صلاحية شاشة الحسابات التحليلية.")
             End If
             If Not SilaSubLedgerSettings.IsEnabled() Then
@@ -308,7 +308,7 @@ Public Class FrmSubLedgerParties
         Dim treeID = FocusedTreeID()
         If treeID = 0 Then Return
         ' The statement has its own permission, separate from this screen's.
-        If Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarTreeHaraka", True) Then
+        If Not SilaPermissionEvaluator.CanExecuteLegacyField("BarTreeHaraka", True) Then
             XtraMessageBox.Show(Me, "عذرأ... ليـس لديك الصلاحيـات الازمـة!", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return
         End If
@@ -327,7 +327,7 @@ Public Class FrmSubLedgerParties
             StatusLabel.Text = "اختر حسابًا تحليليًا من الشبكة أولًا."
             Return
         End If
-        If Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarParty", True) Then
+        If Not SilaPermissionEvaluator.CanExecuteLegacyField("BarParty", True) Then
             XtraMessageBox.Show(Me, "عذرأ... ليـس لديك الصلاحيـات الازمـة!", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return
         End If

@@ -73,7 +73,7 @@ Public Class FrmSubLedgerSetup
     Private Sub FormShown(sender As Object, e As EventArgs) Handles Me.Shown
         Try
             ' The exception is caught below, which shows the message and closes the form.
-            If Not GlobalVariables.FormAccess("الحسابات", False) OrElse Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarSubLedgerSetup", True) Then
+            If Not GlobalVariables.FormAccess("الحسابات", False) OrElse Not SilaPermissionEvaluator.CanExecuteLegacyField("BarSubLedgerSetup", True) Then
                 Throw New UnauthorizedAccessException("ليس لديك ترخيص أو صلاحية إعداد الأستاذ المساعد.")
             End If
             ' Without the schema nothing is loaded, so _saveStatusLoaded stays False and saving
@@ -294,7 +294,7 @@ Public Class FrmSubLedgerSetup
 
     Private Sub NewPartyType(sender As Object, e As EventArgs) Handles BtnNewType.Click
         Try
-            If Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarSubLedgerSetup", True) Then
+            If Not SilaPermissionEvaluator.CanExecuteLegacyField("BarSubLedgerSetup", True) Then
                 Throw New UnauthorizedAccessException("ليس لديك صلاحية إعداد الأستاذ المساعد.")
             End If
             ' Map each current caption to its party type before the wizard

@@ -106,7 +106,7 @@ Public Class FrmSubLedgerTypeNew
         Try
             ' Throwing here goes to the Catch below, so a denied user sees the same status and
             ' error dialog as a failed save.
-            If Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarSubLedgerSetup", True) Then
+            If Not SilaPermissionEvaluator.CanExecuteLegacyField("BarSubLedgerSetup", True) Then
                 Throw New UnauthorizedAccessException("ليس لديك صلاحية إعداد الأستاذ المساعد.")
             End If
 
@@ -148,7 +148,7 @@ Public Class FrmSubLedgerTypeNew
 
     Private Sub HideType(ByVal sender As Object, ByVal e As EventArgs) Handles BtnHide.Click
         Try
-            If Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarSubLedgerSetup", True) Then
+            If Not SilaPermissionEvaluator.CanExecuteLegacyField("BarSubLedgerSetup", True) Then
                 Throw New UnauthorizedAccessException("ليس لديك صلاحية إعداد الأستاذ المساعد.")
             End If
 

@@ -18,7 +18,7 @@ Partial Public Class FrmSupplierPerformance
     Private Sub PerformanceLoad(sender As Object, e As EventArgs) Handles MyBase.Load
         EnsureReportShell()
         Try
-            If Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarSupplierPerformance") Then
+            If Not SilaPermissionEvaluator.CanExecuteLegacyField("BarSupplierPerformance") Then
                 Throw New UnauthorizedAccessException("عذرًا... ليس لديك صلاحية «أداء الموردين».")
             End If
             ' The default period runs from 1 January of the current year to today.
@@ -103,7 +103,7 @@ Partial Public Class FrmSupplierPerformance
         ' A negative handle means no data row is focused.
         If View.FocusedRowHandle < 0 Then Exit Sub
         ' Permission is checked on every open, and a refusal only shows a status message.
-        If Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarPurchaseAnalysis") Then
+        If Not SilaPermissionEvaluator.CanExecuteLegacyField("BarPurchaseAnalysis") Then
             StatusLabel.Text = "«تحليل المشتريات» غير متاح لك."
             Exit Sub
         End If

@@ -116,7 +116,7 @@ Public Class FrmSupplierPriceList
         Try
             ' Throwing sends a missing permission through the same report-and-close path as a load
             ' failure.
-            If Not VelratoPermissionEvaluator.CanExecuteLegacyField("BarSupplierPriceList", False) Then Throw New UnauthorizedAccessException("عذرًا... ليس لديك صلاحية «اتفاقيات أسعار الموردين».")
+            If Not SilaPermissionEvaluator.CanExecuteLegacyField("BarSupplierPriceList", False) Then Throw New UnauthorizedAccessException("عذرًا... ليس لديك صلاحية «اتفاقيات أسعار الموردين».")
 
             ' The grid gets an empty source before the slower loads, so it is bound even if they
             ' fail.

@@ -271,7 +271,7 @@ Partial Public Class FrmTree
     Private Sub BtnDelete_Click(sender As Object, e As EventArgs) Handles BtnDelete.Click
         If OBJ.ToDec(TreeID.Text, Nothing) = 0 Then Exit Sub
 
-        If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseSeededCard(Me, SilaBranchCard.Account, CLng(OBJ.ToDec(TreeID.Text, Nothing))) Then Exit Sub
+        If SilaBranchMode.IsBranchDatabase AndAlso SilaBranchMode.RefuseSeededCard(Me, SilaBranchCard.Account, CLng(OBJ.ToDec(TreeID.Text, Nothing))) Then Exit Sub
 
         If Not IsNothing(UserDr) Then
             If UserDr.Item("ChDeleteHaraka") = 0 Then

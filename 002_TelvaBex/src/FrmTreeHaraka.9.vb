@@ -33,7 +33,7 @@ Partial Public Class FrmTreeHaraka
                 Try
                     Dim znRef = SilaMarbleTools.ResolveAccrualInvoice(_QaidID)
                     If znRef IsNot Nothing Then
-                        If VelratoPermissionEvaluator.CanExecuteDocument(znRef.FormType, "View", False) Then
+                        If SilaPermissionEvaluator.CanExecuteDocument(znRef.FormType, "View", False) Then
                             _FNo = znRef.FormType
                             _D = znRef.DocumentType
                             _ID = znRef.DocumentID

@@ -107,7 +107,7 @@ Friend NotInheritable Class FrmTreeRenumberPreview
     End Function
 
     Private Function CheckAccess() As Boolean
-        If VelratoBranchMode.IsBranchDatabase Then
+        If SilaBranchMode.IsBranchDatabase Then
             XtraMessageBox.Show(Me, "إعادة ترقيم الحسابات متاحة من قاعدة الشركة الرئيسية.", Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return False
         End If

@@ -323,7 +323,7 @@ Public Class FrmUserGuide
         For Each name In topic.BarNames()
             ' A failing permission check counts as not allowed, and the next bar is tried.
             Try
-                If VelratoPermissionEvaluator.CanExecuteLegacyField(name, False) Then Return name
+                If SilaPermissionEvaluator.CanExecuteLegacyField(name, False) Then Return name
             Catch
             End Try
         Next

@@ -27,7 +27,7 @@ Public NotInheritable Class MedicalServicePermissions
     Private Shared Function HasFlag(name As String) As Boolean
         Dim legacy As Boolean, resolved As Boolean
         ' A legacy role field, when it resolves, overrides the user row entirely.
-        If VelratoPermissionEvaluator.TryLegacyRoleField(name, legacy) Then Return legacy
+        If SilaPermissionEvaluator.TryLegacyRoleField(name, legacy) Then Return legacy
         If TelvaBexModule.UserDr Is Nothing Then Return False
         If Not TelvaBexModule.UserDr.Table.Columns.Contains(name) OrElse TelvaBexModule.UserDr.IsNull(name) Then Return False
         ' Any non-zero value grants the flag. A missing column or NULL denies it.

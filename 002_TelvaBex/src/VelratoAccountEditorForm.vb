@@ -1294,7 +1294,7 @@ Friend Class VelratoAccountEditorForm
         If _changeNumber Is Nothing Then Return
         Dim currentId As Long = CLng([OBJ].ToDec(TreeID.Text, Nothing))
         ' Numbering actions are unavailable in a branch database and without edit rights.
-        Dim canEditNumber As Boolean = Not VelratoBranchMode.IsBranchDatabase AndAlso UserCan("ChEditHaraka")
+        Dim canEditNumber As Boolean = Not SilaBranchMode.IsBranchDatabase AndAlso UserCan("ChEditHaraka")
         _changeNumber.Properties.Buttons(0).Visible = canEditNumber
         _changeNumber.Properties.Buttons(0).Enabled = canEditNumber AndAlso currentId > 0 AndAlso Not IsSystemAccount(currentId)
         Dim actionId As Long = If(_chart, FocusedAccountId(), currentId)
@@ -1319,7 +1319,7 @@ Friend Class VelratoAccountEditorForm
         If selectedId <= 0 OrElse Not CheckWriteContext("ChEditHaraka", selectedId) Then
             Return
         End If
-        If VelratoBranchMode.IsBranchDatabase Then
+        If SilaBranchMode.IsBranchDatabase Then
             Warn("إعادة ترقيم الحسابات متاحة من قاعدة الشركة الرئيسية.")
             Return
         End If
@@ -1371,7 +1371,7 @@ Friend Class VelratoAccountEditorForm
         End If
         ' Seeded accounts may be refused in a branch database. Id 0 and the main database skip
         ' that check.
-        Return seededId <= 0 OrElse Not VelratoBranchMode.IsBranchDatabase OrElse Not VelratoBranchMode.RefuseSeededCard(Me, SilaBranchCard.Account, seededId)
+        Return seededId <= 0 OrElse Not SilaBranchMode.IsBranchDatabase OrElse Not SilaBranchMode.RefuseSeededCard(Me, SilaBranchCard.Account, seededId)
     End Function
 
     Private Function SupportsSettlement(treeId As Long) As Boolean

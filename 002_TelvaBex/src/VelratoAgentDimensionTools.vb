@@ -107,11 +107,11 @@ Public NotInheritable Class VelratoAgentDimensionTools
             ' This generation is taken before the read and compared again afterwards. If
             ' permissions change while the report runs, the result is dropped and the user is
             ' asked to repeat the request.
-            Dim generation = VelratoPermissionEvaluator.GenerationForReader(source, userNo)
+            Dim generation = SilaPermissionEvaluator.GenerationForReader(source, userNo)
             Dim reportSubject = CaptureSubject(ctx)
             ' Any one of the listed fields is enough. It is re-evaluated here against a fresh
             ' subject, separately from the tool's AnyPermission list.
-            If Not permissions.Any(Function(field) VelratoPermissionEvaluator.EvaluateLegacyPermissionFor(reportSubject, field, False).ExecuteAllowed) Then
+            If Not permissions.Any(Function(field) SilaPermissionEvaluator.EvaluateLegacyPermissionFor(reportSubject, field, False).ExecuteAllowed) Then
                 Return SilaAgentToolResult.Fail("لا تملك صلاحية هذا التقرير في مصدر البيانات الحالي.")
             End If
             Dim settings As New DataTable()
@@ -150,7 +150,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
                     Dim result = read()
                     ' The result is already computed at this point, but it is returned only if the
                     ' generation still matches.
-                    If generation <> VelratoPermissionEvaluator.GenerationForReader(source, userNo) Then
+                    If generation <> SilaPermissionEvaluator.GenerationForReader(source, userNo) Then
                         Return SilaAgentToolResult.Fail("تغيرت صلاحيات التقرير أثناء القراءة؛ أعد الطلب للحصول على نتيجة جديدة.")
                     End If
                     Return result
@@ -166,7 +166,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
     End Function
 
     Private Shared Function FreshPermission(ctx As SilaAgentToolContext, field As String, Optional fallback As Boolean = False) As Boolean
-        Return VelratoPermissionEvaluator.EvaluateLegacyPermissionFor(CaptureSubject(ctx), field, fallback).ExecuteAllowed
+        Return SilaPermissionEvaluator.EvaluateLegacyPermissionFor(CaptureSubject(ctx), field, fallback).ExecuteAllowed
     End Function
 
     ''' <summary>
@@ -259,7 +259,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
     ''' separate from Nothing.
     ''' </summary>
     Friend Shared Function AllowedBranches(ctx As SilaAgentToolContext) As HashSet(Of Long)
-        If VelratoPermissionEvaluator.EvaluateLegacyPermissionFor(CaptureSubject(ctx), "ShowAllBranches", False).ExecuteAllowed Then Return Nothing
+        If SilaPermissionEvaluator.EvaluateLegacyPermissionFor(CaptureSubject(ctx), "ShowAllBranches", False).ExecuteAllowed Then Return Nothing
         Return New HashSet(Of Long)(VelratoBranchService.AllowedBranchIds(ctx.ConnectionString, ctx.Session.UserNo))
     End Function
 
@@ -273,8 +273,8 @@ Public NotInheritable Class VelratoAgentDimensionTools
         End If
         Dim userNo = ctx.Session.UserNo
         Dim source = ctx.ConnectionString
-        Dim generation = VelratoPermissionEvaluator.GenerationForReader(source, userNo)
-        Dim snapshot = VelratoPermissionEvaluator.SnapshotForSource(userNo, source, generation)
+        Dim generation = SilaPermissionEvaluator.GenerationForReader(source, userNo)
+        Dim snapshot = SilaPermissionEvaluator.SnapshotForSource(userNo, source, generation)
         If snapshot Is Nothing OrElse snapshot.LoadFailed OrElse snapshot.StoreUnavailable OrElse snapshot.UserNo <> userNo Then
             Throw New InvalidOperationException("تعذر تثبيت صلاحيات مصدر التقرير.")
         End If
@@ -348,7 +348,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
         Dim subject = CaptureSubject(ctx)
         ' A value of 0 means no cost-center filter. This happens for user 0 and for users allowed
         ' to change cost centers.
-        If Not VelratoPermissionEvaluator.EvaluateLegacyPermissionFor(subject, "ChangeTreeCost", False).ExecuteAllowed Then visibleOnly = SecurityNumber(subject, "TreeCostID")
+        If Not SilaPermissionEvaluator.EvaluateLegacyPermissionFor(subject, "ChangeTreeCost", False).ExecuteAllowed Then visibleOnly = SecurityNumber(subject, "TreeCostID")
         Dim table = SilaSubLedgerReportService.LoadAging(cs, controls, SilaSubLedgerControlService.ChartMode(), asOf, byDue, visibleOnly)
         Dim totalSb As New System.Text.StringBuilder()
         Dim bucketCap As New Dictionary(Of String, String) From {
@@ -600,11 +600,11 @@ Public NotInheritable Class VelratoAgentDimensionTools
         ' AllowedBranches returns Nothing only for users who may see all branches. Any branch
         ' restriction, even one branch, is refused here.
         If BranchesEnabled(ctx.ConnectionString) AndAlso AllowedBranches(ctx) IsNot Nothing Then Throw New InvalidOperationException("Native provider requires branch adapter")
-        If Not VelratoPermissionEvaluator.EvaluateLegacyPermissionFor(subject, "ShowHideTree", False).ExecuteAllowed Then Throw New InvalidOperationException("Native provider requires account visibility adapter")
+        If Not SilaPermissionEvaluator.EvaluateLegacyPermissionFor(subject, "ShowHideTree", False).ExecuteAllowed Then Throw New InvalidOperationException("Native provider requires account visibility adapter")
         ' DebtAging passes costFilterSupported because it filters by the user's TreeCostID itself.
         ' Other callers refuse users bound to a cost center.
         If Not costFilterSupported AndAlso
-           Not VelratoPermissionEvaluator.EvaluateLegacyPermissionFor(subject, "ChangeTreeCost", False).ExecuteAllowed AndAlso
+           Not SilaPermissionEvaluator.EvaluateLegacyPermissionFor(subject, "ChangeTreeCost", False).ExecuteAllowed AndAlso
            SecurityNumber(subject, "TreeCostID") > 0 Then
             Throw New InvalidOperationException("Native provider requires cost center adapter")
         End If

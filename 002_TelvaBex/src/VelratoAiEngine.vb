@@ -121,7 +121,7 @@ Public NotInheritable Class VelratoAiEngine
 
         Try
             ' If reading the fiscal-year start fails, that line is left out of the prompt.
-            Dim yearStart = VelratoSchemaCatalog.GetProgramYearStartDate()
+            Dim yearStart = SilaSchemaCatalog.GetProgramYearStartDate()
             If yearStart.HasValue Then
                 stable.AppendLine("- بداية السنة المالية: " & yearStart.Value.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture))
             End If

@@ -234,7 +234,7 @@ Public Shared ReadOnly Property TelegramBindingMode() As Integer
         ' If the connection string cannot be obtained, it stays "". No query runs, an empty set is
         ' cached, and every setting reads as its default.
         Try
-            connectionString = VelratoSchemaCatalog.GetConnectionString()
+            connectionString = SilaSchemaCatalog.GetConnectionString()
         Catch
         End Try
 

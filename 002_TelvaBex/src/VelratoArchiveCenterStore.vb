@@ -376,7 +376,7 @@ Public Class VelratoArchiveCenterStore
         ' permission prior cannot ask, so it is pre-computed natively as a
         ' generation here and carried by the exact background session.
         Dim generation = SilaPermissionPriorPolicyStore.CurrentNativeGeneration(ConnectionString, UserID)
-        VelratoPermissionEvaluator.Invalidate()
+        SilaPermissionEvaluator.Invalidate()
         Dim level As SilaDocumentClassificationLevel
         Using probe = OpenConnection()
             Dim probeUser = Principal(probe, Nothing)
@@ -535,7 +535,7 @@ Public Class VelratoArchiveCenterStore
         If UserID = VelratoWorkspaceAuthorizationService.CurrentUserNumber() Then
             ' Read and Export map to no operation, so they need no resource grant.
             Dim operation As String = If(action = "Add", "create", If(action = "Delete", "delete", If(action = "Edit", "edit", String.Empty)))
-            If operation <> String.Empty AndAlso Not VelratoPermissionEvaluator.CanExecuteResource("archive.file", operation, True) Then
+            If operation <> String.Empty AndAlso Not SilaPermissionEvaluator.CanExecuteResource("archive.file", operation, True) Then
                 Throw New UnauthorizedAccessException("لا تملك صلاحية هذا الإجراء في الأرشيف.")
             End If
         End If
@@ -613,7 +613,7 @@ Public Class VelratoArchiveCenterStore
            Not Long.TryParse(parts(2), file) OrElse file <= 0 OrElse
            Not Guid.TryParse(parts(3), revision) Then Throw New UnauthorizedAccessException("هوية مرفق الأرشيف غير صالحة.")
         ' Cached permission results are dropped, so sharing uses the sender's current rights.
-        VelratoPermissionEvaluator.Invalidate()
+        SilaPermissionEvaluator.Invalidate()
         Dim sender = Principal(c, tx) : PrepareQuery(c, sender, tx)
         Dim reference As VelratoArchiveFileRef
         Using command = QueryCommand(c, sender, "SELECT * FROM (" & AuthorizedSql(c, sender, tx) & ") files WHERE StorageKind=@storage AND FileID=@file")

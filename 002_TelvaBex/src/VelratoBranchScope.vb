@@ -79,7 +79,7 @@ Public NotInheritable Class VelratoBranchScope
         Dim branchDb As Boolean
         Try
             ' A failure reading the mode is treated as not being a branch database.
-            branchDb = VelratoBranchMode.IsBranchDatabase
+            branchDb = SilaBranchMode.IsBranchDatabase
         Catch
             branchDb = False
         End Try
@@ -271,7 +271,7 @@ Public NotInheritable Class VelratoBranchScope
             End If
 
             ' A failure here reaches the Catch and reads as not allowed.
-            If VelratoBranchMode.IsBranchDatabase Then
+            If SilaBranchMode.IsBranchDatabase Then
                 Return False
             End If
 
@@ -367,7 +367,7 @@ Public NotInheritable Class VelratoBranchScope
         ' A change in any of them misses the cache even before the two minutes run out.
         Dim key As String = connKey & "|" &
                             VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity() & "|" &
-                            VelratoPermissionEvaluator.InvalidationStamp.ToString(CultureInfo.InvariantCulture) & "|" &
+                            SilaPermissionEvaluator.InvalidationStamp.ToString(CultureInfo.InvariantCulture) & "|" &
                             Convert.ToString(TelvaBexModule.User, CultureInfo.InvariantCulture) & "|" &
                             CurrentBranchID.ToString(CultureInfo.InvariantCulture)
 
@@ -462,7 +462,7 @@ Public NotInheritable Class VelratoBranchScope
             ' Re-resolve the permissions fresh before building the snapshot.
             Invalidate()
             ' Each call re-resolves the permissions instead of using the two-minute cache.
-            VelratoPermissionEvaluator.RevalidateLive()
+            SilaPermissionEvaluator.RevalidateLive()
             Dim snap As ScopeSnapshot = CurrentSnapshot()
             If Not snap.Enabled Then
                 Return ""

@@ -235,7 +235,7 @@ Public NotInheritable Class VelratoBranchStatusItems
                 fore = Color.ForestGreen
             End If
             ' The licence warning is added in every local state, but never while online or lost.
-            Dim licence = VelratoBranchMode.LicenceNoticeLine()
+            Dim licence = SilaBranchMode.LicenceNoticeLine()
             If licence.Length > 0 Then
                 shown &= " · " & LicenceWarning
                 tip &= ControlChars.CrLf & licence

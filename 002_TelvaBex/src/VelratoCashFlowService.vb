@@ -1426,7 +1426,7 @@ Public NotInheritable Class VelratoCashFlowService
         Dim result As New DataTable()
         Using connection As New SqlConnection(connectionString)
             connection.Open()
-            Using reportAccess = VelratoClassifiedCostReadScope.Enter(connection, Nothing, False)
+            Using reportAccess = SilaClassifiedCostReadScope.Enter(connection, Nothing, False)
                 Using command As New SqlCommand(sql, connection)
                     command.CommandTimeout = 180
                     If parameters IsNot Nothing AndAlso parameters.Length > 0 Then command.Parameters.AddRange(parameters)
@@ -1446,7 +1446,7 @@ Public NotInheritable Class VelratoCashFlowService
         End If
         Using connection As New SqlConnection(connectionString)
             connection.Open()
-            Using reportAccess = VelratoClassifiedCostReadScope.Enter(connection, Nothing, False)
+            Using reportAccess = SilaClassifiedCostReadScope.Enter(connection, Nothing, False)
                 Using command As New SqlCommand(sql, connection)
                     command.CommandTimeout = 180
                     If parameters IsNot Nothing AndAlso parameters.Length > 0 Then command.Parameters.AddRange(parameters)

@@ -128,7 +128,7 @@ Public NotInheritable Class VelratoClientUpdateChecker
             ' These returns happen before _started is set, so headless hosts and branch databases
             ' skip checking without blocking a later call.
             If SilaHeadlessCompanyHost.IsHeadless Then Return
-            If VelratoBranchMode.IsBranchDatabase Then Return
+            If SilaBranchMode.IsBranchDatabase Then Return
 
             ' المنتجات غير سيلا لا تُفحص.
             If Not SilaUpdateProductPolicy.IsSilaProduct() Then Return

@@ -69,7 +69,7 @@ Public NotInheritable Class VelratoDocumentHistory
     ''' <summary>هل يقدر المستخدم الحالي يعرض سجل الحركة؟</summary>
     Public Shared Function CanView() As Boolean
         Try
-            Return VelratoPermissionEvaluator.CanExecute(PermissionKey, False)
+            Return SilaPermissionEvaluator.CanExecute(PermissionKey, False)
         Catch
             Return False
         End Try

@@ -63,7 +63,7 @@ Public NotInheritable Class VelratoProductionReceiptService
     ''' enforced only when the user has an assigned store above 0 and ChangeStore is zero.
     ''' </summary>
     Private Shared Sub RequireReceiptAccess(storeID As Long)
-        If Not VelratoPermissionEvaluator.EvaluateLegacyPermission("BarFatoraEstelam", False).ExecuteAllowed Then Throw New UnauthorizedAccessException("ليس لديك صلاحية استلام الإنتاج.")
+        If Not SilaPermissionEvaluator.EvaluateLegacyPermission("BarFatoraEstelam", False).ExecuteAllowed Then Throw New UnauthorizedAccessException("ليس لديك صلاحية استلام الإنتاج.")
         If storeID > 0 AndAlso UserDr IsNot Nothing AndAlso UserDr.Table.Columns.Contains("StoreID") AndAlso UserDr.Table.Columns.Contains("ChangeStore") Then
             Dim assignedStoreID = CLng(OBJ.ToDec(UserDr("StoreID"), Nothing))
             If assignedStoreID > 0 AndAlso CObj(OBJ.ToDec(UserDr("ChangeStore"), Nothing)) = 0 AndAlso assignedStoreID <> storeID Then Throw New UnauthorizedAccessException("مخزن استلام الإنتاج خارج نطاق صلاحيات المستخدم.")

@@ -142,7 +142,7 @@ Public NotInheritable Class VelratoFailureDiagnostics
                                            requested As MessageBoxIcon) As MessageBoxIcon
         If requested <> MessageBoxIcon.Hand Then Return requested
         If IsBusyFailure(failure) Then Return MessageBoxIcon.Exclamation
-        If VelratoBranchMode.IsGuardError(failure) Then Return MessageBoxIcon.Exclamation
+        If SilaBranchMode.IsGuardError(failure) Then Return MessageBoxIcon.Exclamation
         ' Every check after this one reads failure members, so this must stay ahead of them.
         If failure Is Nothing Then Return MessageBoxIcon.Hand
         If VelratoStartupPerformanceSwitches.CashierPrintRecovery AndAlso

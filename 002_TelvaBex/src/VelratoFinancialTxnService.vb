@@ -1252,7 +1252,7 @@ Public NotInheritable Class VelratoFinancialTxnService
     ' the access of the creator's group.
     Public Shared Function CreateBook(cs As String, sheetName As String, userNo As Long) As SilaFinancialTxnResult
         ' User 0 is allowed without the permission check.
-        Dim allowed = (userNo = 0 OrElse VelratoPermissionEvaluator.CanExecuteLegacyField("BarSheet", False))
+        Dim allowed = (userNo = 0 OrElse SilaPermissionEvaluator.CanExecuteLegacyField("BarSheet", False))
         Return CreateBook(cs, sheetName, userNo, allowed)
     End Function
 

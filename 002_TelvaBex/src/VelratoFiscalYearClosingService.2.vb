@@ -77,7 +77,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
 
         Dim analysis As New VelratoFiscalYearClosingAnalysisResult With {.PeriodToDate = periodToDate.Date}
 
-        If VelratoBranchMode.IsBranchDatabase Then
+        If SilaBranchMode.IsBranchDatabase Then
             AddStep(analysis, "BRANCHES", BranchesStepName, False, BranchDatabaseLine, False)
         Else
             AddBranchesStep(analysis, connectionString)

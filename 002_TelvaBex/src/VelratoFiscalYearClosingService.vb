@@ -20,7 +20,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
 
             ' A single blocking step with no override makes CompleteAnalysis refuse execution,
             ' even with override.
-            If VelratoBranchMode.IsBranchDatabase Then
+            If SilaBranchMode.IsBranchDatabase Then
                 AddStep(result, "BRANCHES", BranchesStepName, False, BranchDatabaseLine)
                 Return CompleteAnalysis(result)
             End If

@@ -66,7 +66,7 @@ Public NotInheritable Class VelratoGuideLinks
         ' The same permission evaluator decides for every surface.
         Try
             ' Any exception from the evaluator denies the element.
-            Return VelratoPermissionEvaluator.CanExecuteLegacyField(bar, False)
+            Return SilaPermissionEvaluator.CanExecuteLegacyField(bar, False)
         Catch
             Return False
         End Try

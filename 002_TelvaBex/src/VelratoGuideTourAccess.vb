@@ -32,7 +32,7 @@ Friend NotInheritable Class VelratoGuideTourAccess
             If [step].Products.Length > 0 AndAlso Not [step].Products.Contains(audience.Product, StringComparer.OrdinalIgnoreCase) Then Return "SkippedProduct"
             If [step].Scope <> String.Empty AndAlso Not VelratoModuleAccessService.ScopeAvailable([step].Scope) Then Return "SkippedLicense"
             If targetBar <> String.Empty Then
-                If openBarIsLegacy AndAlso Not VelratoPermissionEvaluator.CanExecuteLegacyField(targetBar, False) Then Return "SkippedPermission"
+                If openBarIsLegacy AndAlso Not SilaPermissionEvaluator.CanExecuteLegacyField(targetBar, False) Then Return "SkippedPermission"
                 If openBarIsDerivedEntry AndAlso Not SilaGuideRuntime.CanUseDerivedEntry(targetBar) Then Return "SkippedPermission"
 
                 Dim bar = NativeEntryMain(context)
@@ -47,7 +47,7 @@ Friend NotInheritable Class VelratoGuideTourAccess
             End If
 
             For Each permission In [step].Permissions
-                Dim decision = VelratoPermissionEvaluator.EvaluateLegacyPermission(permission, False)
+                Dim decision = SilaPermissionEvaluator.EvaluateLegacyPermission(permission, False)
                 ' Display is always required. Execute is also required unless Expect is "none".
                 If Not decision.DisplayAllowed OrElse ([step].Expect <> "none" AndAlso Not decision.ExecuteAllowed) Then Return "SkippedPermission"
             Next

@@ -194,7 +194,7 @@ Public NotInheritable Class VelratoInvoiceExpenseService
     End Sub
 
     Public Shared Sub SaveLines(connectionString As String, invoice As Long, sheet As Long, lines As IEnumerable(Of VelratoInvoiceExpenseLine), Optional mode As SilaInvoiceExpenseAllocationMode? = Nothing, Optional expectedRows As IEnumerable(Of VelratoInvoiceExpenseLine) = Nothing)
-        VelratoBranchMode.RequireCompanionWrite(SilaBranchHeader.Invoice, invoice, sheet)
+        SilaBranchMode.RequireCompanionWrite(SilaBranchHeader.Invoice, invoice, sheet)
         Using con As New SqlConnection(connectionString)
             con.Open()
             Using tx = con.BeginTransaction(IsolationLevel.Serializable)
@@ -327,7 +327,7 @@ Public NotInheritable Class VelratoInvoiceExpenseService
     End Function
 
     Public Shared Sub SaveAllocationMode(connectionString As String, invoice As Long, sheet As Long, mode As SilaInvoiceExpenseAllocationMode)
-        VelratoBranchMode.RequireCompanionWrite(SilaBranchHeader.Invoice, invoice, sheet)
+        SilaBranchMode.RequireCompanionWrite(SilaBranchHeader.Invoice, invoice, sheet)
         Using con As New SqlConnection(connectionString)
             con.Open()
             Using tx = con.BeginTransaction(IsolationLevel.Serializable)
@@ -351,7 +351,7 @@ Public NotInheritable Class VelratoInvoiceExpenseService
     End Sub
 
     Public Shared Sub SaveAllocationPercentages(connectionString As String, invoice As Long, sheet As Long, percentages As IDictionary(Of Long, Decimal))
-        VelratoBranchMode.RequireCompanionWrite(SilaBranchHeader.Invoice, invoice, sheet)
+        SilaBranchMode.RequireCompanionWrite(SilaBranchHeader.Invoice, invoice, sheet)
         Using con As New SqlConnection(connectionString)
             con.Open()
             Using tx = con.BeginTransaction(IsolationLevel.Serializable)

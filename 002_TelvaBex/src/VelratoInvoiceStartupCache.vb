@@ -31,7 +31,7 @@ Public Module VelratoInvoiceStartupCache
         Dim isBranchDatabase As Boolean
         Try
             ' If branch mode cannot be determined, the book condition is used.
-            isBranchDatabase = VelratoBranchMode.IsBranchDatabase
+            isBranchDatabase = SilaBranchMode.IsBranchDatabase
         Catch
             isBranchDatabase = False
         End Try
@@ -71,7 +71,7 @@ Public Module VelratoInvoiceStartupCache
     Private Function ScopeIdentity() As String
         Dim stamp As Long = 0
         Try
-            stamp = VelratoPermissionEvaluator.InvalidationStamp
+            stamp = SilaPermissionEvaluator.InvalidationStamp
         Catch
         End Try
         ' The invalidation stamp falls back to 0 when it cannot be read, and the key is still

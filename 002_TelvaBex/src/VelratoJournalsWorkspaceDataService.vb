@@ -108,7 +108,7 @@ Public NotInheritable Class VelratoJournalsWorkspaceDataService
 
         ' Without all-scope permission on accounting.journal, only journals saved by the current
         ' user are returned.
-        If Not VelratoPermissionEvaluator.AllResourcesHaveScope(SilaPermissionDataScope.All, "accounting.journal") Then
+        If Not SilaPermissionEvaluator.AllResourcesHaveScope(SilaPermissionDataScope.All, "accounting.journal") Then
             sqlText.Append(" AND ").Append(headerAlias).Append(".SaveUser=").Append(userID.ToString(CultureInfo.InvariantCulture))
         End If
 

@@ -33,7 +33,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
         Dim dr = SilaExecutionUserContext.Current.UserDr
         ' If the ChangeStore column is missing or null, access is denied rather than defaulted.
         If dr Is Nothing OrElse dr.Table Is Nothing OrElse Not dr.Table.Columns.Contains("ChangeStore") OrElse dr.IsNull("ChangeStore") Then Return False
-        Return VelratoPermissionEvaluator.CanExecuteLegacyField("ChangeStore", False)
+        Return SilaPermissionEvaluator.CanExecuteLegacyField("ChangeStore", False)
     End Function
     Private Shared Sub GuardOutputStorePermission(con As SqlConnection, tx As SqlTransaction, sheet As Long, header As DataRow, output As SilaManufacturingBatchOutput, previous As SilaManufacturingBatchOutput)
         Dim defaultOrSaved As Long

@@ -8,11 +8,11 @@ Public NotInheritable Class VelratoManufacturingDemandService
     Private Sub New()
     End Sub
     Public Shared Function CanDisplay() As Boolean
-        Return VelratoModuleAccessService.ManufacturingActivityAvailable() AndAlso VelratoPermissionEvaluator.EvaluateLegacyPermission("BarFatoraEntaj", False).DisplayAllowed
+        Return VelratoModuleAccessService.ManufacturingActivityAvailable() AndAlso SilaPermissionEvaluator.EvaluateLegacyPermission("BarFatoraEntaj", False).DisplayAllowed
     End Function
     Public Shared Function CanCreate() As Boolean
         ' Creation needs the module, the legacy execute right and the document-14 create right.
-        Return VelratoModuleAccessService.ManufacturingActivityAvailable() AndAlso VelratoPermissionEvaluator.EvaluateLegacyPermission("BarFatoraEntaj", False).ExecuteAllowed AndAlso VelratoPermissionEvaluator.CanExecuteDocument(14, "Create", False)
+        Return VelratoModuleAccessService.ManufacturingActivityAvailable() AndAlso SilaPermissionEvaluator.EvaluateLegacyPermission("BarFatoraEntaj", False).ExecuteAllowed AndAlso SilaPermissionEvaluator.CanExecuteDocument(14, "Create", False)
     End Function
     Public Shared Function MovementCoverageApplySql(ByVal movementAlias As String) As String
         ' An empty alias falls back to "h".
@@ -286,7 +286,7 @@ Public NotInheritable Class VelratoManufacturingDemandService
         If Not SchemaReady(con, tx) Then Throw New InvalidOperationException("يلزم تحديث جداول التصنيع المجمّع قبل استخدام اقتراح الإنتاج.")
         ' Reading by movement and reading by invoice are gated by different source-report
         ' permissions.
-        If Not VelratoPermissionEvaluator.EvaluateLegacyPermission(If(selection.MovementIDs.Count > 0, "BarMakhzonHaraka", "BarFatoraHaraka"), False).ExecuteAllowed Then Throw New UnauthorizedAccessException("ليست لديك صلاحية قراءة التقرير المصدر لإنشاء الإنتاج.")
+        If Not SilaPermissionEvaluator.EvaluateLegacyPermission(If(selection.MovementIDs.Count > 0, "BarMakhzonHaraka", "BarFatoraHaraka"), False).ExecuteAllowed Then Throw New UnauthorizedAccessException("ليست لديك صلاحية قراءة التقرير المصدر لإنشاء الإنتاج.")
         ' The selection is held in session temp tables. Every later query in this preview must run
         ' on the same connection.
         CreateSelectionTables(con, tx, selection)

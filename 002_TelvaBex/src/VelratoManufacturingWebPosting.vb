@@ -31,7 +31,7 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         loadRecipes As Boolean) As VelratoManufacturingBatchDocument
         ' The permission check comes first, so a denied user gets UnauthorizedAccessException
         ' before any draft is built.
-        If Not VelratoPermissionEvaluator.CanExecuteDocument(14, "Create", True) Then
+        If Not SilaPermissionEvaluator.CanExecuteDocument(14, "Create", True) Then
             Throw New UnauthorizedAccessException("ليس لديك إذن إنشاء مذكرة التصنيع.")
         End If
         Return SilaManufacturingBatchService.CreateDraft(
@@ -286,7 +286,7 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
                            "Approve", "Edit")
         ' 14 is the same document code passed to every permission check and snapshot call in this
         ' class.
-        If Not VelratoPermissionEvaluator.CanExecuteDocument(14, operation, True) Then
+        If Not SilaPermissionEvaluator.CanExecuteDocument(14, operation, True) Then
             Throw New UnauthorizedAccessException("ليس لديك إذن هذه العملية على مذكرة التصنيع.")
         End If
         Return SilaInvoiceDocumentPostingService.SaveManufacturingWithin(con, tx, request)
@@ -302,7 +302,7 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         revaluationPreviewToken As String)
         ' Permission is checked before the lifecycle delete is called. Without "Delete" rights
         ' nothing is touched.
-        If Not VelratoPermissionEvaluator.CanExecuteDocument(14, "Delete", True) Then
+        If Not SilaPermissionEvaluator.CanExecuteDocument(14, "Delete", True) Then
             Throw New UnauthorizedAccessException("ليس لديك صلاحية حذف هذا المستند.")
         End If
         VelratoInvoiceDocumentLifecycleService.Delete(

@@ -284,7 +284,7 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
         End Using
         ' Caches are cleared only after a successful commit. A failed setup skips this line and
         ' leaves the cached state as it was.
-        VelratoOrderWorkflowSettings.Invalidate() : VelratoPermissionEvaluator.Invalidate()
+        VelratoOrderWorkflowSettings.Invalidate() : SilaPermissionEvaluator.Invalidate()
         Return result
     End Function
 

@@ -19,7 +19,7 @@ Partial Public Module SilaPayrollService
 
         ' On a branch database, a non-empty refusal from the outbox stops the delete before
         ' anything is written.
-        If VelratoBranchMode.IsBranchDatabase Then
+        If SilaBranchMode.IsBranchDatabase Then
             Dim refusal As String = SilaBranchOutbox.OwnedRefusal(OBJ.SQLconn.ConnectionString, "R", payrollRunId)
             If refusal <> "" Then Return refusal
         End If
@@ -268,8 +268,8 @@ ORDER BY PayrollComponentID")
     End Function
 
     Private Function WithBranchMark(ByVal runNo As String) As String
-        If Not VelratoBranchMode.IsBranchDatabase Then Return runNo
-        Dim mark As String = "-ف" & VelratoBranchMode.BranchID.ToString(CultureInfo.InvariantCulture)
+        If Not SilaBranchMode.IsBranchDatabase Then Return runNo
+        Dim mark As String = "-ف" & SilaBranchMode.BranchID.ToString(CultureInfo.InvariantCulture)
         ' The text before the mark is shortened, never the mark, keeping the total within 50
         ' characters.
         If runNo.Length + mark.Length > 50 Then runNo = runNo.Substring(0, 50 - mark.Length)

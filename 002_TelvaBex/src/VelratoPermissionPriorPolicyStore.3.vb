@@ -167,7 +167,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
                                                   .Version = version,
                                                   .ScopeMode = scope.Value}
         Next
-        VelratoPermissionEvaluator.LoadRoleLegacyInto(role, connection, transaction)
+        SilaPermissionEvaluator.LoadRoleLegacyInto(role, connection, transaction)
         BindRoleCapacities(role, stamp.RoleInstance.ToString("N"), records)
         For Each saved In role.Profiles
             ' A zero contract version means no AC record was bound, so those resources are left

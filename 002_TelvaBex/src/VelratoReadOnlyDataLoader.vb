@@ -692,7 +692,7 @@ Public Module VelratoReadOnlyDataLoader
         Try
             Using connection As New SqlConnection(companyConnection)
                 connection.Open()
-                Using VelratoClassifiedCostReadScope.Enter(connection, Nothing, True)
+                Using SilaClassifiedCostReadScope.Enter(connection, Nothing, True)
                     Using command = New SqlCommand(sql, connection)
                         Using reader = command.ExecuteReader()
                             For i = 0 To reader.FieldCount - 1
@@ -739,7 +739,7 @@ Public Module VelratoReadOnlyDataLoader
 
                             Using connection As New SqlConnection(sourceConnection)
                                 connection.Open()
-                                Using VelratoClassifiedCostReadScope.Enter(connection, Nothing, True)
+                                Using SilaClassifiedCostReadScope.Enter(connection, Nothing, True)
                                     Using command = New SqlCommand(String.Join(vbCrLf & ";" & vbCrLf, classifiedSql), connection)
                                         command.CommandTimeout = Math.Max(1, commandTimeoutSeconds)
                                         Using linked = cancellationToken.Register(Sub() CancelCommand(command))

@@ -543,7 +543,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
 
         ' Unrestricted viewing needs scope All on every one of the five receipt resources. Missing
         ' any one limits rows to documents saved by the current user.
-        Dim canViewAllReceipts As Boolean = VelratoPermissionEvaluator.AllResourcesHaveScope(
+        Dim canViewAllReceipts As Boolean = SilaPermissionEvaluator.AllResourcesHaveScope(
             SilaPermissionDataScope.All,
             "receipts.collection",
             "receipts.payment",
@@ -685,7 +685,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
         Return Await VelratoReadOnlyDataLoader.GetCachedDataTableAsync(
             "VelratoWorkspace.ReceiptSheets." & CLng(OBJ.ToDec(User, Nothing)).ToString(Globalization.CultureInfo.InvariantCulture) & "." & typeList &
             "|b" & CurrentBranchID.ToString(Globalization.CultureInfo.InvariantCulture) & "|p" &
-            VelratoPermissionEvaluator.InvalidationStamp.ToString(Globalization.CultureInfo.InvariantCulture) & "|" & branchCondition,
+            SilaPermissionEvaluator.InvalidationStamp.ToString(Globalization.CultureInfo.InvariantCulture) & "|" & branchCondition,
             sql, 30, cancellationToken)
     End Function
 

@@ -169,7 +169,7 @@ Public NotInheritable Class VelratoReferenceSession
         ' Caches and evaluated permissions are cleared first, so nothing read from an earlier
         ' database survives into this session.
         VelratoReadOnlyDataLoader.ClearSessionCache()
-        VelratoPermissionEvaluator.Invalidate()
+        SilaPermissionEvaluator.Invalidate()
         Dim userText As String = userNo.ToString(CultureInfo.InvariantCulture)
         TelvaBexModule.User = userText
 

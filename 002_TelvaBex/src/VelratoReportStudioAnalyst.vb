@@ -749,7 +749,7 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
             ' If the year start cannot be read, YearStart stays Nothing and presets resolve
             ' without it.
             Try
-                Dim yearStart As Date? = VelratoSchemaCatalog.GetProgramYearStartDate()
+                Dim yearStart As Date? = SilaSchemaCatalog.GetProgramYearStartDate()
                 If yearStart.HasValue Then turn.YearStart = yearStart.Value
             Catch
             End Try

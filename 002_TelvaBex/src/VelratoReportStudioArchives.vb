@@ -117,10 +117,10 @@ Friend NotInheritable Class VelratoReportStudioArchives
                     End If
                 End Using
             End If
-            Dim generation As String = VelratoPermissionEvaluator.GenerationForReader(archiveSource, parent.Actor)
+            Dim generation As String = SilaPermissionEvaluator.GenerationForReader(archiveSource, parent.Actor)
             If generation Is Nothing Then Return VelratoReportStudioContext.DenyArchiveUser(archive.FiscalYear)
             Dim userRow As DataRow = SilaPermissionDiagnostics.LoadLegacyRow(parent.Actor, archiveSource)
-            Dim snapshot As SilaPermissionSnapshot = VelratoPermissionEvaluator.SnapshotForSource(parent.Actor, archiveSource, generation)
+            Dim snapshot As SilaPermissionSnapshot = SilaPermissionEvaluator.SnapshotForSource(parent.Actor, archiveSource, generation)
             ' The snapshot must load from an available store and belong to the same user, or the
             ' session is denied.
             If snapshot Is Nothing OrElse snapshot.LoadFailed OrElse snapshot.StoreUnavailable OrElse snapshot.UserNo <> parent.Actor Then
@@ -145,7 +145,7 @@ Friend NotInheritable Class VelratoReportStudioArchives
                 End If
                 execution.CurrentBranchID = parent.WorkBranch
                 currencyAllowed = VelratoModuleAccessService.ScopeAvailable("Currency")
-                branchScopeAllowed = VelratoPermissionEvaluator.EvaluateLegacyPermissionFor(subject, "ShowAllBranches", False).ExecuteAllowed
+                branchScopeAllowed = SilaPermissionEvaluator.EvaluateLegacyPermissionFor(subject, "ShowAllBranches", False).ExecuteAllowed
             End Using
             Return VelratoReportStudioContext.CreateArchiveContext(parent, archiveSource, generation, currencyAllowed, branchScopeAllowed, programSnapshot, subject, snapshot.NativeSourceBinding, userRow)
         Catch ex As Exception

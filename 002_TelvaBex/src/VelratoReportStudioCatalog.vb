@@ -125,7 +125,7 @@ Friend NotInheritable Class VelratoReportStudioCatalog
             Dim yearStart As Date? = Nothing
             ' Any failure reading the year start is swallowed, and Resolve then gets Nothing.
             Try
-                Dim y = VelratoSchemaCatalog.GetProgramYearStartDate()
+                Dim y = SilaSchemaCatalog.GetProgramYearStartDate()
                 If y.HasValue Then yearStart = y.Value
             Catch
             End Try

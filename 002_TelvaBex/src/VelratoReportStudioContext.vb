@@ -211,10 +211,10 @@ Public NotInheritable Class VelratoReportStudioContext
             prog.ImportRow(ProgDr)
             ' The generation is pinned first, and the permission snapshot below is loaded for
             ' exactly that generation. A Nothing generation denies.
-            Dim generation As String = VelratoPermissionEvaluator.GenerationForReader(source, current)
+            Dim generation As String = SilaPermissionEvaluator.GenerationForReader(source, current)
             If generation Is Nothing Then Return Deny("تعذر تثبيت جيل الصلاحيات.")
             Dim userRow As DataRow = SilaPermissionDiagnostics.LoadLegacyRow(current, source)
-            Dim authority As SilaPermissionSnapshot = VelratoPermissionEvaluator.SnapshotForSource(current, source, generation)
+            Dim authority As SilaPermissionSnapshot = SilaPermissionEvaluator.SnapshotForSource(current, source, generation)
             ' A snapshot that failed to load, came from an unavailable store, or belongs to
             ' another user number is rejected rather than used.
             If authority Is Nothing OrElse authority.LoadFailed OrElse
@@ -239,7 +239,7 @@ Public NotInheritable Class VelratoReportStudioContext
                 ' Capture final availability decisions to immutable context fields. Same-thread
                 ' preparation may rely on the isolated scope above; any later demand uses Subject.
                 currencyAccess = VelratoModuleAccessService.ScopeAvailable("Currency")
-                seeAll = VelratoPermissionEvaluator.
+                seeAll = SilaPermissionEvaluator.
                          EvaluateLegacyPermissionFor(subject, "ShowAllBranches",
                                                     False).ExecuteAllowed
             End Using
@@ -251,7 +251,7 @@ Public NotInheritable Class VelratoReportStudioContext
             End If
             ' Compared with the generation pinned above; any change between the two reads
             ' denies.
-            If VelratoPermissionEvaluator.GenerationForReader(source, current) <> generation Then
+            If SilaPermissionEvaluator.GenerationForReader(source, current) <> generation Then
                 Return Deny("تغيّرت الصلاحيات أثناء التحضير.")
             End If
             ' Differences in Application Name alone are not treated as a company change; see
@@ -300,8 +300,8 @@ Public NotInheritable Class VelratoReportStudioContext
             Dim authority As VelratoAiArtifactAuthority.Snapshot = VelratoAiArtifactAuthority.Capture(source, current, sessionId)
             Dim user As SilaWebPrints.PrintUser = SilaWebPrints.LoadPrintUser(source, current)
             Dim userRow As DataRow = SilaPermissionDiagnostics.LoadLegacyRow(current, source)
-            Dim generation As String = VelratoPermissionEvaluator.GenerationForReader(source, current)
-            Dim permissionAuthority As SilaPermissionSnapshot = VelratoPermissionEvaluator.SnapshotForSource(current, source, generation)
+            Dim generation As String = SilaPermissionEvaluator.GenerationForReader(source, current)
+            Dim permissionAuthority As SilaPermissionSnapshot = SilaPermissionEvaluator.SnapshotForSource(current, source, generation)
             If permissionAuthority Is Nothing OrElse permissionAuthority.LoadFailed OrElse
                 permissionAuthority.StoreUnavailable OrElse permissionAuthority.UserNo <> current Then
                 Return Deny("تعذر تثبيت صلاحيات المستخدم.")
@@ -326,7 +326,7 @@ Public NotInheritable Class VelratoReportStudioContext
             Dim context2 = New VelratoReportStudioContext(
                 source, current, generation, "web:" & sessionId.ToString("D"), sessionId.ToString("D"), branch,
                 True, Nothing, currencyAccess,
-                VelratoPermissionEvaluator.
+                SilaPermissionEvaluator.
                 EvaluateLegacyPermissionFor(subject, "ShowAllBranches",
                                            False).ExecuteAllowed,
                 prog, subject, permissionAuthority.NativeSourceBinding, userRow)
@@ -401,14 +401,14 @@ Public NotInheritable Class VelratoReportStudioContext
                 False
             ' Switching the working branch after capture invalidates the context.
             If CLng(OBJ.ToDec(CurrentBranchID)) <> WorkBranch Then Return False
-            If VelratoPermissionEvaluator.GenerationForReader(Source, Actor) <> Generation Then Return False
+            If SilaPermissionEvaluator.GenerationForReader(Source, Actor) <> Generation Then Return False
             If readPrivacy AndAlso
                VelratoAiArtifactAuthority.ReadPrivacy(Source) <> PrivacyGeneration Then Return False
             If OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing OrElse
                Not SameCompany(OBJ.SQLconn.ConnectionString, Source) Then Return False
             ' The snapshot is reloaded for the pinned generation, and its source binding must
             ' still equal the captured one.
-            Dim current As SilaPermissionSnapshot = VelratoPermissionEvaluator.SnapshotForSource(Actor, Source, Generation)
+            Dim current As SilaPermissionSnapshot = SilaPermissionEvaluator.SnapshotForSource(Actor, Source, Generation)
             If current Is Nothing OrElse current.UserNo <> Actor Then Return False
             Return current.NativeSourceBinding = SourceBinding
         Catch
@@ -451,13 +451,13 @@ Public NotInheritable Class VelratoReportStudioContext
             ' Web contexts and native contexts prepared after isolation retain this cached
             ' exact subject so archive demand is not affected by fallback timing.
             If Subject IsNot Nothing Then
-                Return VelratoPermissionEvaluator.
+                Return SilaPermissionEvaluator.
                        EvaluateLegacyPermissionFor(Subject, flag,
                                                     False).ExecuteAllowed
             End If
             ' With no subject, as in a denied context, the flag is evaluated for the user on
             ' the current thread.
-            Return VelratoPermissionEvaluator.EvaluateLegacyPermission(flag,
+            Return SilaPermissionEvaluator.EvaluateLegacyPermission(flag,
                                                                     False).ExecuteAllowed
         Catch ex As Exception
             VelratoFailureDiagnostics.Capture(

@@ -116,10 +116,10 @@ Friend NotInheritable Class VelratoReportStudioTemplates
         ' scope belongs to another user, or, for a restricted scope, when no assigned branch holds
         ' this book.
         If String.IsNullOrWhiteSpace(permissionKey) OrElse
-           Not VelratoPermissionEvaluator.EvaluateFor(context.Subject, permissionKey, False).ExecuteAllowed Then Return Nothing
+           Not SilaPermissionEvaluator.EvaluateFor(context.Subject, permissionKey, False).ExecuteAllowed Then Return Nothing
         Dim definition = SilaPermissionCatalog.Find(permissionKey)
         If definition Is Nothing Then Return Nothing
-        Dim printScope = VelratoPermissionEvaluator.ResourceScopePredicateFor(context.Subject,definition.ResourceKey, "Print")
+        Dim printScope = SilaPermissionEvaluator.ResourceScopePredicateFor(context.Subject,definition.ResourceKey, "Print")
         If printScope.Failed OrElse printScope.BoundUserNo <> context.Actor Then 
             Return Nothing
         End If

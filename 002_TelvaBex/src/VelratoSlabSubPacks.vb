@@ -50,7 +50,7 @@ Public NotInheritable Class VelratoSlabSubPacks
 
     Public Shared Function CanSplit() As Boolean
         Try
-            Return VelratoPermissionEvaluator.Evaluate(SplitPermissionKey, False).ExecuteAllowed
+            Return SilaPermissionEvaluator.Evaluate(SplitPermissionKey, False).ExecuteAllowed
         Catch ex As Exception
             VelratoFailureDiagnostics.Capture(ex, "VelratoSlabSubPacks.CanSplit", "", Nothing)
             Return False

@@ -8,13 +8,13 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
 
     Public Shared Function BuildSalesLines(plan As SilaQueryPlan) As String
         Dim where = SilaSqlFilterBuilder.BuildViewFatoraWhere(plan, "v")
-        Dim documentDateSql = VelratoSchemaCatalog.GetViewFatoraDocumentDateExpression("v")
-        Dim fatoraIdSql = VelratoSchemaCatalog.GetViewFatoraExpression("v", "fatora_id")
-        Dim treeNameSql = VelratoSchemaCatalog.GetViewFatoraExpression("v", "tree_name")
-        Dim itemNameSql = VelratoSchemaCatalog.GetViewFatoraExpression("v", "item_name")
-        Dim quantitySql = VelratoSchemaCatalog.GetViewFatoraExpression("v", "quantity")
-        Dim priceSql = VelratoSchemaCatalog.GetViewFatoraExpression("v", "price")
-        Dim lineTotalSql = VelratoSchemaCatalog.GetViewFatoraExpression("v", "line_total")
+        Dim documentDateSql = SilaSchemaCatalog.GetViewFatoraDocumentDateExpression("v")
+        Dim fatoraIdSql = SilaSchemaCatalog.GetViewFatoraExpression("v", "fatora_id")
+        Dim treeNameSql = SilaSchemaCatalog.GetViewFatoraExpression("v", "tree_name")
+        Dim itemNameSql = SilaSchemaCatalog.GetViewFatoraExpression("v", "item_name")
+        Dim quantitySql = SilaSchemaCatalog.GetViewFatoraExpression("v", "quantity")
+        Dim priceSql = SilaSchemaCatalog.GetViewFatoraExpression("v", "price")
+        Dim lineTotalSql = SilaSchemaCatalog.GetViewFatoraExpression("v", "line_total")
 
         Dim sql As New StringBuilder()
         sql.AppendLine(SilaReportOutputPolicy.BuildSelectPrefix(plan, 50))

@@ -1014,7 +1014,7 @@ Public NotInheritable Class VelratoStartupCoordinator
                                           End Try
                                       End Function)
         ' The grant's licence horizon sets the branch deadline.
-        If decision IsNot Nothing Then VelratoBranchMode.SetLicenceDeadline(VelratoBranchLicence.DeadlineOf(Nothing, company))
+        If decision IsNot Nothing Then SilaBranchMode.SetLicenceDeadline(VelratoBranchLicence.DeadlineOf(Nothing, company))
         Return decision
     End Function
 

@@ -188,7 +188,7 @@ Public NotInheritable Class VelratoSubLedgerPickPolicy
         End If
         If Not VelratoModuleAccessService.PermissionLicenseAllowed(permission, False) Then Return False
         If VelratoWorkspaceAuthorizationService.CurrentUserNumber = 0 Then Return True
-        Return VelratoPermissionEvaluator.CanExecuteLegacyField(permission, False)
+        Return SilaPermissionEvaluator.CanExecuteLegacyField(permission, False)
     End Function
 
     Public Shared Function CurrentGroupMode() As Integer
@@ -242,7 +242,7 @@ Public NotInheritable Class VelratoSubLedgerPickPolicy
             If(connectionString, ""),
             VelratoWorkspaceAuthorizationService.CurrentUserNumber().ToString(CultureInfo.InvariantCulture),
             VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity(),
-            VelratoPermissionEvaluator.InvalidationStamp.ToString(CultureInfo.InvariantCulture),
+            SilaPermissionEvaluator.InvalidationStamp.ToString(CultureInfo.InvariantCulture),
             CurrentGroupMode().ToString(CultureInfo.InvariantCulture),
             CInt(role).ToString(CultureInfo.InvariantCulture),
             If(typeHint, ""),

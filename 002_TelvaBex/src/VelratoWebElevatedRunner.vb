@@ -35,15 +35,15 @@ Friend NotInheritable Class VelratoWebElevatedRunner
             setupPath As String, setupLog As String,
             startServices As Boolean, provision As SilaWebProvisionRequest,
             tlsHost As String, tunnelHost As String, tunnelTokenFile As String) As String
-        Dim args As New StringBuilder("-NoProfile -ExecutionPolicy Bypass -File " & VelratoWebLocalServer.Quote(script) & " -ResultFile " & VelratoWebLocalServer.Quote(resultFile))
+        Dim args As New StringBuilder("-NoProfile -ExecutionPolicy Bypass -File " & SilaWebLocalServer.Quote(script) & " -ResultFile " & SilaWebLocalServer.Quote(resultFile))
         ' -SetupLog is passed only together with -SetupPath.
-        If Not String.IsNullOrEmpty(setupPath) Then args.Append(" -SetupPath ").Append(VelratoWebLocalServer.Quote(setupPath)).Append(" -SetupLog ").Append(VelratoWebLocalServer.Quote(setupLog))
+        If Not String.IsNullOrEmpty(setupPath) Then args.Append(" -SetupPath ").Append(SilaWebLocalServer.Quote(setupPath)).Append(" -SetupLog ").Append(SilaWebLocalServer.Quote(setupLog))
         If startServices Then args.Append(" -StartServices")
         ' The provision arguments are appended directly, with no separating space added here.
         If provision IsNot Nothing Then args.Append(provision.ScriptArguments())
-        If Not String.IsNullOrWhiteSpace(tlsHost) Then args.Append(" -TlsHost ").Append(VelratoWebLocalServer.Quote(tlsHost))
-        If Not String.IsNullOrWhiteSpace(tunnelHost) Then args.Append(" -TunnelHost ").Append(VelratoWebLocalServer.Quote(tunnelHost))
-        If Not String.IsNullOrWhiteSpace(tunnelTokenFile) Then args.Append(" -TunnelTokenFile ").Append(VelratoWebLocalServer.Quote(tunnelTokenFile))
+        If Not String.IsNullOrWhiteSpace(tlsHost) Then args.Append(" -TlsHost ").Append(SilaWebLocalServer.Quote(tlsHost))
+        If Not String.IsNullOrWhiteSpace(tunnelHost) Then args.Append(" -TunnelHost ").Append(SilaWebLocalServer.Quote(tunnelHost))
+        If Not String.IsNullOrWhiteSpace(tunnelTokenFile) Then args.Append(" -TunnelTokenFile ").Append(SilaWebLocalServer.Quote(tunnelTokenFile))
         Return args.ToString()
     End Function
 
@@ -79,7 +79,7 @@ Friend NotInheritable Class VelratoWebElevatedRunner
         Dim provision As SilaWebProvisionRequest = Nothing
         Dim exitCode As Integer = -1
         Try
-            If plan.ProvisionCompany Then provision = VelratoWebLocalServer.PrepareProvision(connectionString, companyName)
+            If plan.ProvisionCompany Then provision = SilaWebLocalServer.PrepareProvision(connectionString, companyName)
             ' Install runs only when prepared is Ok and not Current; otherwise no -SetupPath is
             ' passed even if InstallServer is set.
             Dim installNeeded = plan.InstallServer AndAlso prepared IsNot Nothing AndAlso prepared.Ok AndAlso Not prepared.Current
@@ -96,8 +96,8 @@ Friend NotInheritable Class VelratoWebElevatedRunner
             Using scriptStream = New FileStream(script, FileMode.Open, FileAccess.Read, FileShare.Read)
                 ' An already elevated process starts PowerShell directly with no window; otherwise
                 ' elevation is requested.
-                Dim startInfo As ProcessStartInfo = If(VelratoWebLocalServer.IsElevated(), New ProcessStartInfo(VelratoWebLocalServer.PowerShellPath(), args) With {.UseShellExecute = False, .CreateNoWindow = True}, VelratoWebLocalServer.ElevatedStartInfo(VelratoWebLocalServer.PowerShellPath(), args))
-                Using process = VelratoWebLocalServer.StartElevated(startInfo)
+                Dim startInfo As ProcessStartInfo = If(SilaWebLocalServer.IsElevated(), New ProcessStartInfo(SilaWebLocalServer.PowerShellPath(), args) With {.UseShellExecute = False, .CreateNoWindow = True}, SilaWebLocalServer.ElevatedStartInfo(SilaWebLocalServer.PowerShellPath(), args))
+                Using process = SilaWebLocalServer.StartElevated(startInfo)
                     ' On timeout the process is not waited on any further, but the Finally cleanup
                     ' still runs.
                     If Not process.WaitForExit(WaitMilliseconds) Then Return Fail(answer, "استغرقت خطوة إذن المسؤول أكثر من نصف ساعة. اضغط «تحديث» بعد قليل، وإن لم يعمل سيلا ويب فاضغط «تشغيل سيلا ويب».", "")
@@ -115,7 +115,7 @@ Friend NotInheritable Class VelratoWebElevatedRunner
             End If
             If result.OkSteps.Contains(VelratoWebElevatedPlan.StepServices) Then VelratoWebEvents.Add("شُغّل خادم سيلا ويب.")
             If result.OkSteps.Contains(VelratoWebElevatedPlan.StepProvision) AndAlso provision IsNot Nothing Then
-                Dim server = VelratoWebLocalServer.Locate()
+                Dim server = SilaWebLocalServer.Locate()
                 SilaWebProvisionMarker.WriteAfterSuccess(provision.Database, provision.DataSource, If(server Is Nothing, "", server.Version))
                 VelratoWebEvents.Add("رُبطت الشركة بخادم سيلا ويب المحلي.")
             End If
@@ -147,7 +147,7 @@ Friend NotInheritable Class VelratoWebElevatedRunner
         Finally
             ' Runs on every path, including early returns and the timeout, so the provision data,
             ' token file and result file are discarded.
-            VelratoWebLocalServer.DiscardProvision(provision)
+            SilaWebLocalServer.DiscardProvision(provision)
             SilaWebSecureLink.DiscardTunnelTokenFile(plan.TunnelTokenFile)
             Try
                 If File.Exists(resultFile) Then File.Delete(resultFile)

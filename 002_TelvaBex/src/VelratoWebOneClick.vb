@@ -24,7 +24,7 @@ Public NotInheritable Class VelratoWebOneClick
     Friend Shared Function ServerHealthNow() As SilaWebServerHealth
         ' A pinned test value wins over the real health file in both ReadState and Run.
         If TestServerHealth IsNot Nothing Then Return TestServerHealth
-        Return VelratoWebLocalServer.ReadHealth()
+        Return SilaWebLocalServer.ReadHealth()
     End Function
 
     ''' <summary>Where this company's web session stands, without changing anything — the dialog opens with it.</summary>
@@ -554,7 +554,7 @@ Friend NotInheritable Class VelratoWebOneClickHost
     End Function
 
     Public Function ServerInstalled() As Boolean Implements ISilaWebOneClickHost.ServerInstalled
-        Return VelratoWebLocalServer.Locate() IsNot Nothing
+        Return SilaWebLocalServer.Locate() IsNot Nothing
     End Function
 
     Public Function PrepareServer(progress As Action(Of String), token As CancellationToken) As SilaWebOneClickAnswer Implements ISilaWebOneClickHost.PrepareServer
@@ -575,7 +575,7 @@ Friend NotInheritable Class VelratoWebOneClickHost
     End Function
 
     Public Function ServerRunning() As Boolean Implements ISilaWebOneClickHost.ServerRunning
-        Return VelratoWebLocalServer.ReadStatus().Running
+        Return SilaWebLocalServer.ReadStatus().Running
     End Function
 
     Public Function ServerLinkState() As String Implements ISilaWebOneClickHost.ServerLinkState
@@ -635,7 +635,7 @@ Friend NotInheritable Class VelratoWebOneClickHost
     End Function
 
     Public Function RepairWebLogin() As SilaWebOneClickAnswer Implements ISilaWebOneClickHost.RepairWebLogin
-        Dim provisioned = VelratoWebLocalServer.ProvisionCompany(repo.ConnectionString, companyName)
+        Dim provisioned = SilaWebLocalServer.ProvisionCompany(repo.ConnectionString, companyName)
         Return New SilaWebOneClickAnswer With {.Ok = provisioned.Ok, .Message = provisioned.Message, .Code = provisioned.Code, .NeedsUser = Not provisioned.Ok}
     End Function
 
@@ -657,7 +657,7 @@ Friend NotInheritable Class VelratoWebOneClickHost
     End Function
 
     Public Function LanUrl() As String Implements ISilaWebOneClickHost.LanUrl
-        Return VelratoWebLocalServer.LanUrl(VelratoWebLocalServer.Locate())
+        Return SilaWebLocalServer.LanUrl(SilaWebLocalServer.Locate())
     End Function
 
     Public Function OnlineUrl() As String Implements ISilaWebOneClickHost.OnlineUrl

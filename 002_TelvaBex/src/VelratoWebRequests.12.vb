@@ -70,7 +70,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' Later activity on the receipt waits with the guard code.
         Dim deleteReason As String = ""
         Dim kind As Char = If(deleting, "D"c, "E"c)
-        If Not VelratoBranchMode.ChangeAllowed(c, tx, "E"c, key, deleteReason, kind) Then
+        If Not SilaBranchMode.ChangeAllowed(c, tx, "E"c, key, deleteReason, kind) Then
             Return BranchDocWaiting(row, offline, facts, BranchDocLaterCode, "document_id",
                 currentAfterCode, sheetID, sheetID, documentID, Nothing)
         End If

@@ -132,7 +132,7 @@ Friend NotInheritable Class VelratoWebServerDownloader
                         "معلومات خادم سيلا ويب على الإنترنت غير صالحة الآن. اضغط «تشغيل سيلا ويب» بعد ساعة، وإن تكرر فتواصل مع دعم سيلا.", True)
                 End If
                 '// الإصدار المثبت فعلاً أحدث أو يعادله، فلا تنزيل.
-                Dim installed = VelratoWebLocalServer.Locate()
+                Dim installed = SilaWebLocalServer.Locate()
                 ' IsDottedVersion is required because CompareVersions would read an unparsable
                 ' installed version as zeros.
                 If installed IsNot Nothing AndAlso IsDottedVersion(installed.Version) AndAlso
@@ -300,7 +300,7 @@ Friend NotInheritable Class VelratoWebServerDownloader
     End Function
 
     Friend Shared Function InstallOutcome(exitCode As Integer, version As String) As SilaWebProvisionResult
-        Dim installed = VelratoWebLocalServer.Locate()
+        Dim installed = SilaWebLocalServer.Locate()
         ' Success needs exit code 0 and an installed version exactly equal to the one prepared.
         If exitCode = 0 AndAlso installed IsNot Nothing AndAlso CompareVersions(installed.Version, version) = 0 Then
             Return New SilaWebProvisionResult(True, "ثُبّت خادم سيلا ويب " & version & " على هذا الجهاز.")
@@ -442,7 +442,7 @@ Friend NotInheritable Class VelratoWebServerDownloader
     Friend Shared Function RunInstaller(setupPath As String, version As String) As Integer
         If TestInstallerExitCode.HasValue Then
             If TestInstallerExitCode.Value = 0 Then
-                VelratoWebLocalServer.TestInstall = New SilaWebServerInstall With {
+                SilaWebLocalServer.TestInstall = New SilaWebServerInstall With {
                     .InstallDir = Path.GetDirectoryName(setupPath),
                     .Version = version}
             End If
@@ -450,15 +450,15 @@ Friend NotInheritable Class VelratoWebServerDownloader
         End If
         Dim arguments = SetupArguments(ResetSetupLog())
         Dim startInfo As ProcessStartInfo
-        If VelratoWebLocalServer.IsElevated() Then
+        If SilaWebLocalServer.IsElevated() Then
             startInfo = New ProcessStartInfo(setupPath, arguments) With {
                 .UseShellExecute = False,
                 .CreateNoWindow = True
             }
         Else
-            startInfo = VelratoWebLocalServer.ElevatedStartInfo(setupPath, arguments)
+            startInfo = SilaWebLocalServer.ElevatedStartInfo(setupPath, arguments)
         End If
-        Using installerProcess = VelratoWebLocalServer.StartElevated(startInfo)
+        Using installerProcess = SilaWebLocalServer.StartElevated(startInfo)
             ' 1,200,000 ms is 20 minutes. When the wait expires, 1460 is returned instead of an
             ' exit code, and the process is not stopped.
             If Not installerProcess.WaitForExit(InstallWaitMilliseconds) Then Return 1460

@@ -38,7 +38,7 @@ Friend NotInheritable Class VelratoWebServiceUpdateJob
                 Return Failed("رابط قائمة تحديث خادم الويب غير صالح.")
             End If
 
-            Dim serverInstall = VelratoWebLocalServer.Locate()
+            Dim serverInstall = SilaWebLocalServer.Locate()
             If serverInstall Is Nothing OrElse String.IsNullOrWhiteSpace(serverInstall.InstallDir) Then
                 Return Failed("خادم سيلا ويب غير مثبت على هذا الجهاز؛ لا شيء يُحدَّث.")
             End If
@@ -51,7 +51,7 @@ Friend NotInheritable Class VelratoWebServiceUpdateJob
             Dim elevatedScript = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, ElevatedScriptName)
             ' When already elevated, the update script runs directly, so the bundled helper is
             ' only required on the non-elevated path.
-            If VelratoWebLocalServer.IsElevated() Then
+            If SilaWebLocalServer.IsElevated() Then
                 Return RunDirect(updateScript, manifestUrl)
             End If
 
@@ -67,11 +67,11 @@ Friend NotInheritable Class VelratoWebServiceUpdateJob
 
     Private Shared Function RunDirect(updateScript As String, manifestUrl As String) As SilaServiceJobOutcome
         Try
-            Dim arguments = "-NoProfile -ExecutionPolicy Bypass -File " & VelratoWebLocalServer.Quote(updateScript) &
-                " -ManifestUrl " & VelratoWebLocalServer.Quote(manifestUrl)
+            Dim arguments = "-NoProfile -ExecutionPolicy Bypass -File " & SilaWebLocalServer.Quote(updateScript) &
+                " -ManifestUrl " & SilaWebLocalServer.Quote(manifestUrl)
             ' Only standard output is redirected. Standard error is left alone, so no unread
             ' pipe can fill and stall the child.
-            Dim psi As New ProcessStartInfo(VelratoWebLocalServer.PowerShellPath(), arguments) With {
+            Dim psi As New ProcessStartInfo(SilaWebLocalServer.PowerShellPath(), arguments) With {
                 .UseShellExecute = False,
                 .CreateNoWindow = True,
                 .RedirectStandardOutput = True,
@@ -123,24 +123,24 @@ Friend NotInheritable Class VelratoWebServiceUpdateJob
             ' marker check below fails instead of reading a missing file.
             File.WriteAllText(actionResultPath, "", New UTF8Encoding(False))
             Dim actionArguments As String = "-NoProfile -ExecutionPolicy Bypass -File " &
-                VelratoWebLocalServer.Quote(elevatedScript) &
-                " -ResultFile " & VelratoWebLocalServer.Quote(actionResultPath) & " -UpdateManifestUrl " &
-                VelratoWebLocalServer.Quote(manifestUrl)
+                SilaWebLocalServer.Quote(elevatedScript) &
+                " -ResultFile " & SilaWebLocalServer.Quote(actionResultPath) & " -UpdateManifestUrl " &
+                SilaWebLocalServer.Quote(manifestUrl)
             ' Holding the helper script open with FileShare.Read lets the child read it. Any
             ' attempt to open it for writing fails until the process exits.
             Using scriptLock = New FileStream(elevatedScript, FileMode.Open, FileAccess.Read, FileShare.Read)
                 Dim actionInfo As ProcessStartInfo
                 ' Run only calls this when not elevated, but elevation is read again here. An
                 ' elevated process starts PowerShell hidden, with no UAC prompt.
-                If VelratoWebLocalServer.IsElevated() Then
-                    actionInfo = New ProcessStartInfo(VelratoWebLocalServer.PowerShellPath(), actionArguments) With {
+                If SilaWebLocalServer.IsElevated() Then
+                    actionInfo = New ProcessStartInfo(SilaWebLocalServer.PowerShellPath(), actionArguments) With {
                         .UseShellExecute = False,
                         .CreateNoWindow = True
                     }
                 Else
-                    actionInfo = VelratoWebLocalServer.ElevatedStartInfo(VelratoWebLocalServer.PowerShellPath(), actionArguments)
+                    actionInfo = SilaWebLocalServer.ElevatedStartInfo(SilaWebLocalServer.PowerShellPath(), actionArguments)
                 End If
-                Using actionProcess = VelratoWebLocalServer.StartElevated(actionInfo)
+                Using actionProcess = SilaWebLocalServer.StartElevated(actionInfo)
                     If Not actionProcess.WaitForExit(DirectTimeoutMilliseconds) Then
                         Return Failed("استغرقت خطوة إذن المسؤول أكثر من نصف ساعة؛ أعد «تشغيل الآن» من «خدمات سيلا».")
                     End If

@@ -28,7 +28,7 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
         Dim authenticatedUser As Long = -1
         Try
             ' Branch databases stop here, before any licence, schema or storage work.
-            If VelratoBranchMode.IsBranchDatabase Then
+            If SilaBranchMode.IsBranchDatabase Then
                 Return New SilaWhatsAppRuntimeCreateResult With {
                     .DiagnosticCode = "WA_BRANCH_SERVER",
                     .UserMessageArabic = "هذا الإجراء يعمل مع الاتصال بالشركة."

@@ -115,7 +115,7 @@ Partial Public NotInheritable Class VelratoWorkspaceAuthorizationService
         If permissionModuleKey <> String.Empty Then
             result.ModuleAllowed = moduleDefinition IsNot Nothing AndAlso
                 moduleDefinition.HasCommands AndAlso
-                (VelratoPermissionEvaluator.Evaluate(permissionModuleKey, False).DisplayAllowed OrElse
+                (SilaPermissionEvaluator.Evaluate(permissionModuleKey, False).DisplayAllowed OrElse
                  HospitalMovementPageAllowed(result.ModuleKey))
         Else
             result.ModuleAllowed = moduleDefinition IsNot Nothing AndAlso
@@ -164,7 +164,7 @@ Partial Public NotInheritable Class VelratoWorkspaceAuthorizationService
             Return False
         End If
         Try
-            Return VelratoPermissionEvaluator.EvaluateLegacyField("RibbonPageHospitalHaraka", False)
+            Return SilaPermissionEvaluator.EvaluateLegacyField("RibbonPageHospitalHaraka", False)
         Catch
             Return False
         End Try

@@ -72,16 +72,16 @@ End Enum
 Partial Public NotInheritable Class VelratoWorkspaceAuthorizationService
     Public Shared ReadOnly Property CurrentScopeFingerprint() As String
         Get
-            Return VelratoPermissionEvaluator.ScopeFingerprint()
+            Return SilaPermissionEvaluator.ScopeFingerprint()
         End Get
     End Property
 
     Public Shared Function IsSystemAdministratorContext(Optional userId As Long = 0) As Boolean
-        Return VelratoPermissionEvaluator.CurrentIsSystemAdministrator(userId)
+        Return SilaPermissionEvaluator.CurrentIsSystemAdministrator(userId)
     End Function
 
     Public Shared Function CanCurrentUserStartResource(resourceKey As String) As Boolean
-        Return VelratoPermissionEvaluator.HasCurrentResourceAccess(resourceKey)
+        Return SilaPermissionEvaluator.HasCurrentResourceAccess(resourceKey)
     End Function
 End Class
 
@@ -1240,7 +1240,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
 
         ' Unless every listed sales and purchase resource has the All data scope, rows are limited
         ' to documents saved by this user. Reservations (FatoraType=2) stay visible to everyone.
-        If Not VelratoPermissionEvaluator.AllResourcesHaveScope(
+        If Not SilaPermissionEvaluator.AllResourcesHaveScope(
             SilaPermissionDataScope.All,
             New String() {"sales.invoice", "sales.return", "sales.order",
             "purchases.invoice", "purchases.return", "purchases.order"}) Then
@@ -1267,7 +1267,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
         Dim userId As Long = CLng(OBJ.ToDec(User))
         ' The own-records restriction for work orders is skipped for user id 0.
         If userId <> 0 AndAlso
-           Not VelratoPermissionEvaluator.AllResourcesHaveScope(
+           Not SilaPermissionEvaluator.AllResourcesHaveScope(
                SilaPermissionDataScope.All,
                New String() {"workorders.order",
                "workorders.production"}) Then
@@ -1445,7 +1445,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
         Return Await VelratoReadOnlyDataLoader.GetCachedDataTableAsync(
             "VelratoWorkspace.InvoiceSheets." & VelratoWorkspaceAuthorizationService.CurrentScopeIdentity() & "." & typeList &
             "|b" & TelvaBexModule.CurrentBranchID.ToString(CultureInfo.InvariantCulture) &
-            "|p" & VelratoPermissionEvaluator.InvalidationStamp.ToString(CultureInfo.InvariantCulture) & "|" & branchCondition,
+            "|p" & SilaPermissionEvaluator.InvalidationStamp.ToString(CultureInfo.InvariantCulture) & "|" & branchCondition,
             sql, 30, cancellationToken)
     End Function
 

@@ -11,7 +11,7 @@ Partial Public Class FrmEsal
             ' a.TreeCostID columns must keep that alias.
             Dim where As String = VelratoBranchScope.DocumentCondition("BranchID")
 
-            If IsNothing(UserDr) = False AndAlso Not VelratoPermissionEvaluator.ShowsOtherUsersReceipts(FormType_Number) Then where += " AND SaveUser=" & User
+            If IsNothing(UserDr) = False AndAlso Not SilaPermissionEvaluator.ShowsOtherUsersReceipts(FormType_Number) Then where += " AND SaveUser=" & User
 
             ' A user with a cost centre only steps through vouchers whose debit and credit cost
             ' centres both equal that centre.
@@ -391,7 +391,7 @@ OrElse Not isDebitSide AndAlso FormType_Number = 9) Then
         ' This is the control account alone, or the control plus the posting account when they
         ' differ. The count below must then be 1 or 2.
         Dim treeIDs As String = If(controlTreeID > 0 AndAlso controlTreeID <> selectedSide.ControlTreeID, selectedSide.ControlTreeID.ToString() & "," & controlTreeID.ToString(), selectedSide.ControlTreeID.ToString())
-        Dim validCount As Object = OBJ.ToDec(OBJ.GetValue("SELECT COUNT(*) AS N FROM dbo.TblTree a WHERE a.TreeID IN(" & treeIDs & ") AND ISNULL(a.Del,0)=0" & FrmSearchTree.NativeSelectionPredicate(1, VelratoPermissionEvaluator.CanExecuteLegacyField("ShowHideTree", UserDr Is Nothing), ProgDr IsNot Nothing AndAlso OBJ.ToDec(ProgDr("ShowTreeAsTreeCost")) = 1, costCenterID, False), "N"))
+        Dim validCount As Object = OBJ.ToDec(OBJ.GetValue("SELECT COUNT(*) AS N FROM dbo.TblTree a WHERE a.TreeID IN(" & treeIDs & ") AND ISNULL(a.Del,0)=0" & FrmSearchTree.NativeSelectionPredicate(1, SilaPermissionEvaluator.CanExecuteLegacyField("ShowHideTree", UserDr Is Nothing), ProgDr IsNot Nothing AndAlso OBJ.ToDec(ProgDr("ShowTreeAsTreeCost")) = 1, costCenterID, False), "N"))
 
         If Not hasEligibleControl OrElse validCount <> If(controlTreeID > 0 AndAlso controlTreeID <> selectedSide.ControlTreeID, 2, 1) Then
             DevExpress.XtraEditors.XtraMessageBox.Show("الحساب المختار لم يعد متاحًا ضمن نطاق الدفتر وصلاحياتك. اختر حسابًا ماليًا مسموحًا.", "رسالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)

@@ -6,12 +6,12 @@ Partial Public Class FrmFatora
     Inherits DevExpress.XtraEditors.XtraForm
 
     Private Async Sub BtnNewAndDon_Click(sender As Object, e As EventArgs) Handles BtnFatoraDon.Click
-        If VelratoBranchMode.IsBranchDatabase AndAlso
-           VelratoBranchMode.RefuseSeededDocument(Me, SilaBranchHeader.Invoice, OBJ.ToDec(FatoraID.Text, Nothing), DocumentType_Sheet) Then
+        If SilaBranchMode.IsBranchDatabase AndAlso
+           SilaBranchMode.RefuseSeededDocument(Me, SilaBranchHeader.Invoice, OBJ.ToDec(FatoraID.Text, Nothing), DocumentType_Sheet) Then
             Exit Sub
         End If
-        If VelratoBranchMode.IsBranchDatabase AndAlso
-           VelratoBranchMode.RefuseAnsweredDocument(Me, SilaBranchHeader.Invoice, OBJ.ToDec(FatoraID.Text, Nothing), DocumentType_Sheet) Then
+        If SilaBranchMode.IsBranchDatabase AndAlso
+           SilaBranchMode.RefuseAnsweredDocument(Me, SilaBranchHeader.Invoice, OBJ.ToDec(FatoraID.Text, Nothing), DocumentType_Sheet) Then
             Exit Sub
         End If
 
