@@ -138,7 +138,7 @@ Friend NotInheritable Class SilaWebLocalServer
             host = host.Substring(0, comma).Trim()
         End If
         Dim passwordBytes(23) As Byte
-        Using random = Security.Cryptography.RandomNumberGenerator.Create()
+        Using random = System.Security.Cryptography.RandomNumberGenerator.Create()
             random.GetBytes(passwordBytes)
         End Using
         Dim passwordFile = Path.Combine(Path.GetTempPath(), "silaweb-" & Guid.NewGuid().ToString("N") & ".txt")
@@ -178,7 +178,7 @@ Friend NotInheritable Class SilaWebLocalServer
             Using identity = WindowsIdentity.GetCurrent()
                 Return New WindowsPrincipal(identity).IsInRole(WindowsBuiltInRole.Administrator)
             End Using
-        Catch ex As Exception When TypeOf ex Is PlatformNotSupportedException OrElse TypeOf ex Is Security.SecurityException
+        Catch ex As Exception When TypeOf ex Is PlatformNotSupportedException OrElse TypeOf ex Is System.Security.SecurityException
             Return False
         End Try
     End Function
@@ -234,10 +234,10 @@ Friend NotInheritable Class SilaWebLocalServer
     Public Shared Sub WritePrivateFile(filePath As String, content As String)
         File.WriteAllText(filePath, content)
         Try
-            Dim security As New Security.AccessControl.FileSecurity()
+            Dim security As New System.Security.AccessControl.FileSecurity()
             security.SetAccessRuleProtection(True, False)
-            security.AddAccessRule(New Security.AccessControl.FileSystemAccessRule(WindowsIdentity.GetCurrent().User,
-                Security.AccessControl.FileSystemRights.FullControl, Security.AccessControl.AccessControlType.Allow))
+            security.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule(WindowsIdentity.GetCurrent().User,
+                System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.AccessControlType.Allow))
             File.SetAccessControl(filePath, security)
         Catch ex As Exception When TypeOf ex Is PlatformNotSupportedException OrElse TypeOf ex Is NotImplementedException OrElse TypeOf ex Is UnauthorizedAccessException
         End Try
