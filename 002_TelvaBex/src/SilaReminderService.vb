@@ -61,12 +61,15 @@ Public NotInheritable Class SilaReminderService
             For Each source In Sources
                 Dim table = source(0), idColumn = source(1), sheetColumn = source(2)
                 If Not Flag(connection, Nothing, "SELECT CASE WHEN COL_LENGTH(N'dbo." & table & "',N'ReminderDate') IS NOT NULL THEN 1 ELSE 0 END") Then Continue For
+                Dim hasDel = Flag(connection, Nothing, "SELECT CASE WHEN COL_LENGTH(N'dbo." & table & "',N'Del') IS NOT NULL THEN 1 ELSE 0 END")
+                ' Without a saver the document has no recipient of its own.
+                If Not settings.NotifyAllUsers AndAlso Not Flag(connection, Nothing, "SELECT CASE WHEN COL_LENGTH(N'dbo." & table & "',N'SaveUser') IS NOT NULL THEN 1 ELSE 0 END") Then Continue For
                 Dim recipients = If(settings.NotifyAllUsers, "(SELECT UserNo FROM dbo.TblUser)", "(SELECT @user UserNo)")
                 Dim sql = "INSERT dbo.TblReminder(SourceKind,SourceSheetID,SourceID,TargetUserNo,EventAt,LeadMinutes,FireAt,Title,AlertText,ActionType,State,SourceStamp,SaveUser,SaveDate,SaveTime,Del) " &
                           "SELECT @kind," & If(sheetColumn = "", "0", "d." & sheetColumn) & ",d." & idColumn & ",u.UserNo,CONVERT(datetime,d.ReminderDate),@lead," &
                           "DATEADD(minute,-@lead,CONVERT(datetime,d.ReminderDate)),@title,N'',@action,0,CONVERT(nvarchar(10),d.ReminderDate,23),@user,CONVERT(date,GETDATE()),CONVERT(time(0),GETDATE()),0 " &
                           "FROM dbo." & table & " d CROSS JOIN " & recipients & " u " &
-                          "WHERE d.ReminderDate IS NOT NULL AND d.ReminderDate>=CONVERT(date,GETDATE()) AND ISNULL(d.Del,0)<>1 " &
+                          "WHERE d.ReminderDate IS NOT NULL AND d.ReminderDate>=CONVERT(date,GETDATE()) " & If(hasDel, "AND ISNULL(d.Del,0)<>1 ", "") &
                           If(settings.NotifyAllUsers, "", "AND ISNULL(d.SaveUser,0)=@user ") &
                           "AND NOT EXISTS(SELECT 1 FROM dbo.TblReminder r WHERE r.SourceKind=@kind AND r.SourceID=d." & idColumn & " AND r.TargetUserNo=u.UserNo " &
                           "AND r.SourceStamp=CONVERT(nvarchar(10),d.ReminderDate,23) AND r.Del=0)"
