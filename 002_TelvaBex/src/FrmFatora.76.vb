@@ -47,7 +47,7 @@ Partial Public Class FrmFatora
         End Sub
     End Class
 
-    Private Class FatoraJournalContext
+    Friend Class FatoraJournalContext
         Public ConnectionString As String
         Public FatoraID As Long
         Public DocumentType As Long
