@@ -11,7 +11,7 @@ Partial Public Class FrmFatora
     ''' journal query last, so table 0 is the header and the last table is the journal. Returns
     ''' Nothing when the context is stale or any check fails; the caller owns the returned DataSet.
     ''' </summary>
-    Private Async Function ReadSavedInvoicePrintBatchAsync(context As InvoicePrintReadContext, ByVal queries As String()) As Task(Of DataSet)
+    Private Async Function ReadSavedInvoicePrintBatchAsync(context As InvoicePrintReadContext, ByVal ParamArray queries As String()) As Task(Of DataSet)
         If Not IsInvoicePrintReadContextCurrent(context) Then Return Nothing
 
         Dim sql As New List(Of String)

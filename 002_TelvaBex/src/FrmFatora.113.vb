@@ -73,7 +73,7 @@ Partial Public Class FrmFatora
 
             ' The default printer is read once. Direct invoice prints use it, and receipts without
             ' a batch fall back to it.
-            Dim DefPrinterName As String = New Drawing.Printing.PrinterSettings().PrinterName
+            Dim DefPrinterName As String = New System.Drawing.Printing.PrinterSettings().PrinterName
 
             ' Manufacturing sales uses the same invoice renderer but a manufacturing-specific print path.
             If CurrentReadContext.BaseType = 14 AndAlso IsManufacturingBatchUiActive AndAlso LblName <> BtnPrint_Recipt.Name AndAlso (IsPrintTaslem OrElse LblName = BtnPrintTaslem.Name OrElse OBJ.ToDec(ReportFatoraType.SelectedIndex) <= 1) Then

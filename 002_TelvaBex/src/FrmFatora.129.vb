@@ -84,7 +84,7 @@ Partial Public Class FrmFatora
 
             SetItemMelsavel(itmID, 0)
             If FormType_Number = 1 AndAlso OBJ.ToDec(FatoraID.Text) <> 0 Then
-                Await ApplyItemNisbaToFatoraAsync(useAsyncIO)
+                Await ApplyItemNisbaToFatoraAsync(useAsyncIO, itmID, itmName)
             End If
 
             If ProgDr("SystemEdit_Car") = 1 AndAlso GridView1.GetRowCellDisplayText(rowHandle, colCarIDNo).ToString.Trim <> "" AndAlso (

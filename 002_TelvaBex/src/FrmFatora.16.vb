@@ -140,7 +140,7 @@ Partial Public Class FrmFatora
                     ' not carry over to anything painted after the caption.
                     Dim state As Drawing2D.GraphicsState = e.Graphics.Save()
                     Try
-                        e.Graphics.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAliasGridFit
+                        e.Graphics.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAliasGridFit
                         ' Rotating -90 degrees about the centre turns the text to run along the
                         ' rail's length, reading from bottom to top.
                         e.Graphics.TranslateTransform(textRect.Left + textRect.Width / 2, textRect.Top + textRect.Height / 2)

@@ -26,7 +26,7 @@ Partial Public Class FrmFatora
     ' تحد المؤشر التالي
     ' ════════════════════════════════════════════════════════════════════════
 
-    Private Sub EntryRunRedirect(source As Control, resolveTarget As Func(Of Control), attempt As Integer)
+    Private Sub EntryRunRedirect(source As Control, resolveTarget As Func(Of Control), Optional attempt As Integer = 0)
         Try
             If IsDisposed OrElse Disposing Then
                 Return

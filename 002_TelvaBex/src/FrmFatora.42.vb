@@ -360,7 +360,7 @@ Partial Public Class FrmFatora
     End Sub
 
     Private Shared Sub PrintPageHandler(ByVal sender As Object, ByVal e As Printing.PrintPageEventArgs)
-        e.Graphics.DrawString("مؤسسة الأفق للبرمجيات", New Drawing.Font("Segoe UI", 9), Brushes.Black, 0, 0)
+        e.Graphics.DrawString("مؤسسة الأفق للبرمجيات", New System.Drawing.Font("Segoe UI", 9), Brushes.Black, 0, 0)
     End Sub
 
     Private Sub BtnOpenChashDrawer_Click(sender As Object, e As EventArgs) Handles BtnOpenChashDrawer.Click

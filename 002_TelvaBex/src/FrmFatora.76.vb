@@ -100,7 +100,7 @@ Partial Public Class FrmFatora
         ''' The set is ordinal, so the same paper and printer pair is listed once even if it fails
         ''' several times.
         ''' </summary>
-        Public Sub AddTicketFailure(paper As String, printer As String)
+        Public Sub AddTicketFailure(paper As String, Optional printer As String = Nothing)
             If String.IsNullOrWhiteSpace(printer) Then
                 _otherFailures.Add(paper)
             Else

@@ -37,6 +37,23 @@ Partial Public Class FrmFatora
         Public vnt, vnu As z
     End Class
 
+    ' Runs the committed sales posting's UI step (axm.uyf) on the form's thread.
+    Friend Sub PublishAtomicSalesPosting(posting As VelratoSalesInvoicePosting, context As FatoraJournalContext)
+        Dim uiStep As New axm With {.uyc = context, .uyd = posting, .uye = Me}
+        RunPostingUiStep(AddressOf uiStep.uyf)
+    End Sub
+
+    ' Runs the uncommitted sales posting's UI step (axn.uyi) on the form's thread.
+    Friend Sub RestoreAtomicSalesDraftPresentation(context As FatoraJournalContext)
+        Dim uiStep As New axn With {.uyg = context, .uyh = Me}
+        RunPostingUiStep(AddressOf uiStep.uyi)
+    End Sub
+
+    Private Sub RunPostingUiStep(uiStep As z)
+        If IsDisposed OrElse Not IsHandleCreated Then Return
+        If InvokeRequired Then Invoke(uiStep) Else uiStep()
+    End Sub
+
     Partial Friend NotInheritable Class PostingClosure
         Public Connection As SqlClient.SqlConnection
     End Class

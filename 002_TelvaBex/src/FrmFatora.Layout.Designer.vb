@@ -297,7 +297,7 @@ Partial Class FrmFatora
         Me.BtnSearchFatora = New DevExpress.XtraEditors.SimpleButton()
         Me.DocumentWait = New DevExpress.XtraEditors.LabelControl()
         Me.InvoiceServiceCommands = New System.Windows.Forms.Panel()
-        Me.BtnStoreOrders = New SilaStoreCommand()
+        Me.BtnStoreOrders = New SilaStoreCommand(SilaStoreAction.Orders)
         Me.BtnInvoiceLock = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnInvoiceMore = New DevExpress.XtraEditors.DropDownButton()
         Me.BtnPrintMenu = New DevExpress.XtraEditors.DropDownButton()
