@@ -56,7 +56,7 @@ Public Partial Class FrmFatora
             Dim ResetManualAllocationSql = "UPDATE TblFatoraHaraka SET ItemAledafat=NULL WHERE FatoraID=" & TempFatoraID & "  AND DocumentType=" & TempDoucmentType & " "
 
             If IsManufacturingBatchUiActive Then
-                ERR = Await RunManufacturingBatchRawSqlAsync(useAsyncIO, SQL, ResetManualAllocationSql)
+                ERR = Await RunManufacturingBatchRawSqlAsync(useAsyncIO, New String() {SQL, ResetManualAllocationSql})
             ElseIf HasSavedMarbleDetails() Then
                 ' When the marble path reports no change, the method returns before totals are
                 ' recalculated or the header is saved.

@@ -72,7 +72,7 @@ Partial Public Class FrmFatora
                 End If
                 ' Cancel-approval transition: busy shield while the tracked
                 ' completion path runs.
-                Using BusyIndicator = VelratoBusyIndicator.Begin(Me, "جارٍ إلغاء الاعتماد…", 400)
+                Using BusyIndicator = SilaBusyIndicator.Begin(Me, "جارٍ إلغاء الاعتماد…", 400)
                     ' Awaited inside the Using block, so the busy indicator stays up until the
                     ' tracked entry completes.
                     Await RunTrackedUserItemEntryAsync(
@@ -131,7 +131,7 @@ Partial Public Class FrmFatora
                     ' decision use the value from before the save.
                     Dim documentWaitValue = OBJ.ToDec(DocumentWait.Text)
                     ' Suspend / cancel-approval save under a busy shield.
-                    Using BusyIndicator = VelratoBusyIndicator.Begin(Me, If(documentWaitValue = 0, "جارٍ إلغاء الاعتماد…", "جارٍ الحفظ…"), 400)
+                    Using BusyIndicator = SilaBusyIndicator.Begin(Me, If(documentWaitValue = 0, "جارٍ إلغاء الاعتماد…", "جارٍ الحفظ…"), 400)
                         Call EditTblFatora(1, True)
                         If FormType_Number <> 1 AndAlso FormType_Number <> 3 OrElse
                            documentWaitValue = 1 Then

@@ -483,7 +483,7 @@ Partial Public Class FrmFatora
             If EntryTipSeenWriter Is Nothing Then
                 VelratoInvoiceSidePanelPreferences.Write(key, True)
             Else
-                EntryTipSeenWriter(key, True)
+                EntryTipSeenWriter.Invoke(key, True)
             End If
             ' The hint hides itself after 20 seconds.
             _entryTipTimer = New Timer() With {.Interval = 20000}

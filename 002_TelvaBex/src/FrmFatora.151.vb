@@ -892,8 +892,8 @@ Partial Public Class FrmFatora
                     "WHERE f.FatoraID=@invoice AND f.DocumentType=@sheet",
                     InvoiceMinimumRowHeight,
                     vap,
-                    New SqlParameter("@invoice", vaq),
-                    New SqlParameter("@sheet", vas))
+                    {New SqlParameter("@invoice", vaq),
+                    New SqlParameter("@sheet", vas)})
         End Function
 
     End Class

@@ -360,7 +360,7 @@ Partial Public Class FrmFatora
         For Each row As DataRow In table.Rows
             If row.RowState = DataRowState.Deleted OrElse CLng(OBJ.ToDec(row("IDNumber"))) <= 0 Then Continue For
             If CLng(OBJ.ToDec(row("ItemID"))) <> editorItemID OrElse IsMarbleServiceChildRow(row) Then Continue For
-            If row.Table.Columns.Contains("ExpenseItemType") AndAlso OBJ.ToDec(row("ExpenseItemType")) = 1D AndAlso catalog.Services.Any(Function(serviceDefinition) serviceDefinition.ServiceID = editorItemID) Then Continue For
+            If row.Table.Columns.Contains("ExpenseItemType") AndAlso OBJ.ToDec(row("ExpenseItemType")) = 1D AndAlso catalog.Services.Any(Function(serviceDefinition) serviceDefinition.ServiceItemID = editorItemID) Then Continue For
             result.Add(row)
         Next
         ' Never returns an empty list. It falls back to the opened line even when that line is

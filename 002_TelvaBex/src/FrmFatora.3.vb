@@ -448,7 +448,7 @@ Partial Public Class FrmFatora
                 ' new lines of their own.
                 Dim targetExpenseLines As List(Of VelratoInvoiceExpenseLine) =
                     sourceExpenseLines.Select(
-                        Function(line) New VelratoInvoiceExpenseLine() With {.ExpenseTreeId = line.ExpenseTreeId, .Notes = line.Notes, .Value = line.Value}).
+                        Function(line) New VelratoInvoiceExpenseLine() With {.TreeID = line.TreeID, .Note = line.Note, .CurrCredit = line.CurrCredit}).
                     ToList()
                 VelratoInvoiceExpenseService.SaveLines(
                     connectionString, newInvoice, newSheet, targetExpenseLines,

@@ -231,7 +231,7 @@ Partial Public Class FrmFatora
         If OBJ.ToDec(AltahmelQema.Text, Nothing) <> _manufacturingBatchDocument.WorkOrderLoading Then Return True
         For Each output In currentOutputs
             ' A line whose ID is not among the saved lines counts as a change.
-            Dim previous = persisted.FirstOrDefault(Function(line) line.ID = output.ID)
+            Dim previous = persisted.FirstOrDefault(Function(line) line.OutputLineID = output.OutputLineID)
             If previous Is Nothing Then Return True
             If previous.ItemID <> output.ItemID OrElse previous.Quantity <> output.Quantity OrElse
                previous.UnitID <> output.UnitID OrElse previous.UnitFactor <> output.UnitFactor OrElse

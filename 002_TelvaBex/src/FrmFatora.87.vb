@@ -33,7 +33,7 @@ Partial Public Class FrmFatora
             Dim directServiceMode As Object = directServiceRelation
             ' A line counts as a direct service if it is a marble service child row. It also
             ' counts if its expense type is 1 and its ItemID matches a catalog service.
-            Dim isDirectService As Object = IsMarbleServiceChildRow(line) OrElse (directServiceMode AndAlso invoiceCatalog.Services.Any(Function(item) item.ServiceID = directServiceID))
+            Dim isDirectService As Object = IsMarbleServiceChildRow(line) OrElse (directServiceMode AndAlso invoiceCatalog.Services.Any(Function(item) item.ServiceItemID = directServiceID))
             ' Cut options load in parallel only for a non-service line with an item ID. The task
             ' is awaited after the drafts load.
             Dim parentWageTask As Task(Of List(Of VelratoMarbleCutWageOption)) = If(Not isDirectService AndAlso directServiceID > 0, Task.Run(Function() invoiceFactoryService.LoadCutOptions(directServiceID)), Nothing)

@@ -396,7 +396,7 @@ ByVal fastEdit As Boolean)
                 ManufacturingPanelHeightContextKey,
                 _manufacturingPreferredHeight96)
             Else
-                ManufacturingPanelHeightWriter(
+                ManufacturingPanelHeightWriter.Invoke(
                 ManufacturingPanelHeightContextKey,
                 _manufacturingPreferredHeight96)
             End If

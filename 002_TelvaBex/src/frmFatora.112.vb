@@ -61,7 +61,7 @@ Partial Public Class FrmFatora
                     End If
                     Exit Sub
                 End If
-                Dim busyToken = VelratoBusyIndicator.Begin(Me, "جارٍ الاعتماد…", 400)
+                Dim busyToken = SilaBusyIndicator.Begin(Me, "جارٍ الاعتماد…", 400)
                 Dim approvalCompleted As Boolean
                 Try
                     approvalCompleted = Await WaitPendingInvoicePostingAsync("تعذر اعتماد الفاتورة")
@@ -117,7 +117,7 @@ Partial Public Class FrmFatora
                 If Sheet_NewAfterSave = 1 Then OpenNewInvoiceLeavingLedgeredPosting() Else SetFatoraGridNote()
                 Exit Function
             End If
-            Dim busyToken = VelratoBusyIndicator.Begin(Me, "جارٍ الاعتماد…", 400)
+            Dim busyToken = SilaBusyIndicator.Begin(Me, "جارٍ الاعتماد…", 400)
             Dim approvalCompleted As Boolean
             Try
                 approvalCompleted = Await WaitPendingInvoicePostingAsync("تعذر اعتماد الفاتورة")
