@@ -259,14 +259,14 @@ Partial Public Class FrmFatora
             ' Immutable at this request boundary: the posting works on a snapshot
             ' of the field values, not on the caller's collection.
             postingRequest.PurchaseItemFields =
-                If(purchaseItemFields Is Nothing, Nothing, PrivaFen.MainLibalary.OsamaLibalary.SnapshotFieldValues(purchaseItemFields))
+                If(purchaseItemFields Is Nothing, Nothing, PrivaFen.MainLibalary.EvnolorLibalary.SnapshotFieldValues(purchaseItemFields))
             postingRequest.PurchaseItemDiscountPercent = CDec(OBJ.ToDec(CurrAlkhasmNisba.Tag))
             _integratedSaveStage = "native_save_owner"
             ' Read the connection string on the UI thread so the worker does not touch form state.
             Dim approvalOwnerConnectionString As String = TelvaBexModule.OBJ.SQLconn.ConnectionString
             ' Caption: approving, unapproving when the stored document was approved, otherwise
             ' saving.
-            postingResult = RunPostingOffUiThread(Function() DocumentPostingService.Post(approvalOwnerConnectionString, postingRequest),
+            postingResult = RunPostingOffUiThread(Function() SilaInvoiceDocumentPostingService.Save(approvalOwnerConnectionString, postingRequest),
                                                  If(waitState = 0, "جارٍ الاعتماد…",
                                                     If(targetExpectedWaitState = 0, "جارٍ إلغاء الاعتماد…", "جارٍ الحفظ…")))
             ' From here on the posting is committed. Any later exception is handled by the

@@ -156,7 +156,7 @@ Partial Public Class FrmFatora
                 Dim book As String = WindowBookKey()
                 ' The book flag is written before deciding, so the slot it reads agrees with the
                 ' new sheet flag; otherwise a book stored as POS would keep the POS slot.
-                UpdateWindowPrefs(Function(prefs) VelratoInvoiceWindowPreferences.SetBook(prefs, book, pos))
+                UpdateWindowPrefs(Function(prefs) VelratoInvoiceWindowPreferences.WithBook(prefs, book, pos))
                 Try
                     _windowPlacing = True
                     Dim work As Rectangle =
@@ -271,7 +271,7 @@ Partial Public Class FrmFatora
                 choice.Height = normal.Height
                 choice.Maximized = maximized
                 Dim book As String = WindowBookKey()
-                UpdateWindowPrefs(Function(prefs) VelratoInvoiceWindowPreferences.SetSlot(prefs, pos, choice, book))
+                UpdateWindowPrefs(Function(prefs) VelratoInvoiceWindowPreferences.WithBook(VelratoInvoiceWindowPreferences.WithChoice(prefs, pos, choice), book, pos))
             Catch
             End Try
         End If

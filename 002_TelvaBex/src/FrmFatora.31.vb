@@ -143,7 +143,7 @@ Partial Public Class FrmFatora
         Try
             If rows Is Nothing OrElse rows.Rows.Count = 0 OrElse
                 Not rows.Columns.Contains("CurrFatoraTotal") Then Return
-            If Not rows.Cast(Of DataRow)().Any(Function(row) row.IsNull("CurrFatoraTotal")) Then
+            If Not rows.Rows.Cast(Of DataRow)().Any(Function(row) row.IsNull("CurrFatoraTotal")) Then
                 Return
             End If
 

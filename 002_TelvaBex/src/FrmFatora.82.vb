@@ -126,7 +126,7 @@ Partial Public Class FrmFatora
         ' with the user's culture rather than its own.
         Dim currentCultureSync As CultureInfo = CType(CultureInfo.CurrentCulture.Clone(), CultureInfo)
         ' The lambda builds its statements from this array, never from the caller's sequence.
-        Dim fieldsSnapshot As KeyValuePair(Of String, Object)() = PrivaFen.MainLibalary.OsamaLibalary.SnapshotFieldValues(fieldsToInsert)
+        Dim fieldsSnapshot As KeyValuePair(Of String, Object)() = PrivaFen.MainLibalary.EvnolorLibalary.SnapshotFieldValues(fieldsToInsert).ToArray()
         Try
             Dim createDocument As Func(Of VelratoManufacturingBatchDocument) = Function() SilaManufacturingBatchService.ExecuteRawDraftWithIndependentDraftHash(
                     connectionStringSync, documentIDSync, documentTypeSync,

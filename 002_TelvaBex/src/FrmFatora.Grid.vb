@@ -54,7 +54,7 @@ Partial Public Class FrmFatora
     Private Async Sub DispatchGridExpiryDateUpdate(TempIDNumber As Long,
                                                    TempItemID As Long,
                                                    OldSlahiaDate As String)
-        Await RunTrackedUserItemEntryAsync(Async Function() Await UpdateGridExpiryDateFromUserAsync(True, TempIDNumber, TempItemID, OldSlahiaDate))
+        Await RunTrackedUserItemEntryAsync(Function() UpdateGridExpiryDateFromUserAsync(True, TempIDNumber, TempItemID, OldSlahiaDate))
     End Sub
 
     Private Async Function UpdateGridExpiryDateFromUserAsync(useAsyncIO As Boolean,
