@@ -80,14 +80,14 @@ Partial Public Class FrmFatora
     End Function
 
     Private Async Sub AcquireBranchEditable(invoice As Long)
-        Dim currentLease As BranchLease = Nothing
+        Dim currentLease As SilaBranchInvoiceLease = Nothing
         Try
             currentLease = StartBranchLease(invoice, CLng(OBJ.ToDec(DocumentType_Sheet, Nothing)))
             _openingBranchLease = currentLease
             Enabled = False
             Dim leaseToken = SilaCompanyLinkState.TokenFor(OBJ.SQLconn)
             ' Acquire the document lease off the UI thread.
-            Dim acquired = Await Task.Run(Function() currentLease.TryAcquire(leaseToken))
+            Dim acquired = Await Task.Run(Function() currentLease.AcquireOrRenew(True, leaseToken))
             ' The result is ignored if a newer lease replaced this one, or if the entry was
             ' abandoned or cancelled.
             If _branchLease IsNot currentLease OrElse EntryAbandoned() OrElse leaseToken.IsCancellationRequested Then Return

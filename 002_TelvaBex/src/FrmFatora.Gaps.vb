@@ -54,6 +54,17 @@ Partial Public Class FrmFatora
         If InvokeRequired Then Invoke(uiStep) Else uiStep()
     End Sub
 
+    ' The open-lease timer renews the stamp once a minute; closing the form releases it.
+    Private Sub _OpenLeaseTimer_Tick(sender As Object, e As EventArgs)
+        TouchOpenLease(True)
+    End Sub
+
+    Private Sub _OpenLeaseTimer_FormClosed(sender As Object, e As FormClosedEventArgs)
+        ReleaseOpenLease(_openLeaseFatoraId)
+        _openLeaseTimer.Stop()
+        _openLeaseTimer.Dispose()
+    End Sub
+
     Partial Friend NotInheritable Class PostingClosure
         Public Connection As SqlClient.SqlConnection
     End Class
