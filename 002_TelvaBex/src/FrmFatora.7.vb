@@ -60,7 +60,7 @@ Partial Public Class FrmFatora
         _invoiceOrderNeedsReload = False
         ' GridIndex must be writable for the swap in MoveInvoiceFocusedLine.
         If table.Columns.Contains("GridIndex") Then table.Columns("GridIndex").ReadOnly = False
-        If _invoiceOrderReady Then colGridIndex.SortOrder = ColumnSortOrder.Ascending
+        If _invoiceOrderReady Then colGridIndex.SortOrder = DevExpress.Data.ColumnSortOrder.Ascending
         RememberInvoiceSaveStatusIdentity()
         SaveStatus.RefreshStatus()
         UpdateInvoiceLineOrderCommands()
@@ -120,7 +120,7 @@ Partial Public Class FrmFatora
             other("GridIndex") = currentOrder
             ' Drop any user sort and re-sort by GridIndex so the grid shows the new order at once.
             GridView1.ClearSorting()
-            colGridIndex.SortOrder = ColumnSortOrder.Ascending
+            colGridIndex.SortOrder = DevExpress.Data.ColumnSortOrder.Ascending
             _invoiceOrderDirty = True
             ' Any new move withdraws an earlier discard approval, so the next navigation asks
             ' again.
