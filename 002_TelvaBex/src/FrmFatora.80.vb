@@ -64,7 +64,7 @@ Partial Public Class FrmFatora
         If Not HasPendingInvoiceExpenseEdits OrElse Not InvoiceExpenseSnapshotReady Then Return
         Dim uiValues As List(Of VelratoInvoiceExpenseLine) = _expenseEntry.CommitLines().Select(Function(line) SilaInvoiceExpenseGridUi.CloneLine(line)).ToList()
         Dim dbBaseline As List(Of VelratoInvoiceExpenseLine) = _expenseExpected.Select(Function(line) SilaInvoiceExpenseGridUi.CloneLine(line)).ToList()
-        Dim databaseRows As List(Of VelratoInvoiceExpenseLine) = Await Task.Run(Function() GetInvoiceExpenseLines(connection, invoice))
+        Dim databaseRows As List(Of VelratoInvoiceExpenseLine) = Await Task.Run(Function() VelratoInvoiceExpenseService.LoadLines(connection, invoice, sheet))
         If Not ManufacturingBatchContextCurrent(version, connection, invoice, sheet) OrElse Not InvoiceExpenseSnapshotReady Then Return
         ' Throws if the database returns the same ExpenseID twice.
         Dim databaseByExpenseId = databaseRows.ToDictionary(Function(line) line.ExpenseID)
