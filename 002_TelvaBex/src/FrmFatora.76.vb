@@ -47,7 +47,7 @@ Partial Public Class FrmFatora
         End Sub
     End Class
 
-    Private Class FatoraJournalContext
+    Friend Class FatoraJournalContext
         Public ConnectionString As String
         Public FatoraID As Long
         Public DocumentType As Long
@@ -100,7 +100,7 @@ Partial Public Class FrmFatora
         ''' The set is ordinal, so the same paper and printer pair is listed once even if it fails
         ''' several times.
         ''' </summary>
-        Public Sub AddTicketFailure(paper As String, printer As String)
+        Public Sub AddTicketFailure(paper As String, Optional printer As String = Nothing)
             If String.IsNullOrWhiteSpace(printer) Then
                 _otherFailures.Add(paper)
             Else
