@@ -640,7 +640,7 @@ Public Module FendaTraedAssetUiSupport
             End Using
         Catch ex As Exception
             If selectionStillCurrent() Then
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر اختيار الصنف. لم يتم تغيير الاختيار السابق.", ex, "FendaTraedAssetUiSupport.SelectItemInto", Nothing, "تعذر اختيار الصنف. لم يتم تغيير الاختيار السابق." & vbCrLf & ex.Message, MessageBoxIcon.Error, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر اختيار الصنف. لم يتم تغيير الاختيار السابق.", ex, "FendaTraedAssetUiSupport.SelectItemInto", Nothing, "تعذر اختيار الصنف. لم يتم تغيير الاختيار السابق." & vbCrLf & ex.Message, MessageBoxIcon.Error, "")
             End If
         End Try
     End Sub

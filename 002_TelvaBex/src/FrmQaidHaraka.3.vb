@@ -229,13 +229,13 @@ Partial Public Class FrmQaidHaraka
                 End Try
             Catch
             End Try
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmQaidHaraka.BtnPrint_Click", Me, "خطأ: " + ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmQaidHaraka.BtnPrint_Click", Me, "خطأ: " + ex.Message, MessageBoxIcon.Error, "")
         End Try
     End Sub
 
     Private Sub TreeID_KeyDown(sender As Object, e As KeyEventArgs)
         ERR = OBJ.GetDataRowByQuery("SELECT TreeID, ItemName FROM TblItem " & "WHERE TreeID=" & OBJ.ToDec(TreeID.Text), Me)
-        If ERR <> "" Then FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmQaidHaraka.TreeID_KeyDown", Me, MessageBoxIcon.Error) : BtnNew_Click(Nothing, Nothing) : Exit Sub
+        If ERR <> "" Then FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmQaidHaraka.TreeID_KeyDown", Me, MessageBoxIcon.Error) : BtnNew_Click(Nothing, Nothing) : Exit Sub
         FromDate.Select()
     End Sub
 

@@ -110,7 +110,7 @@ Partial Public Class FrmQaidHaraka
             SetUserHistory(0, 0, "عرض تقرير", "عرض [ " & Text & " ]  عند الساعة: " & Now & " ")
 
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("خطـأ في جلب حـركـة الحساب.", ex, "FrmQaidHaraka.BtnSearch_Click", Me, "خطـأ في جلب حـركـة الحساب" & vbCrLf & ex.Message, MessageBoxIcon.Hand, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("خطـأ في جلب حـركـة الحساب.", ex, "FrmQaidHaraka.BtnSearch_Click", Me, "خطـأ في جلب حـركـة الحساب" & vbCrLf & ex.Message, MessageBoxIcon.Hand, "")
         End Try
         scope.Dispose()
         BtnSearch.Enabled = True

@@ -184,7 +184,7 @@ Partial Public Class FrmQaidMaly
                 ERR = OBJ.SqlCommand("UPDATE TblGarmetraAmal SET GarmetraAmalState=1 WHERE GarmetraAmalID=" &
                         OBJ.ToDec(GarmetraAmalID.Text, Nothing) & " AND DocumentType=7777", False)
                 If ERR <> "" Then
-                    FrmSilaErrorDetails.ShowFailure(
+                    FrmVelratoErrorDetails.ShowFailure(
                         "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
                         New InvalidOperationException(ERR),
                         "FrmQaidMaly.SaveTblQaid",
@@ -213,7 +213,7 @@ Partial Public Class FrmQaidMaly
                 ' this failure check happens.
                 If ERR <> "" OrElse OBJ.ToDec(QaidID.Text, Nothing) = 0 Then
 
-                    FrmSilaErrorDetails.ShowFailure(
+                    FrmVelratoErrorDetails.ShowFailure(
                         "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
                         New InvalidOperationException(ERR),
                         "FrmQaidMaly.SaveTblQaid",
@@ -237,7 +237,7 @@ Partial Public Class FrmQaidMaly
                 ' never written without a number.
                 ERR = UpdateTblQaidNoByForm("")
                 If ERR.Trim <> "" Then
-                    FrmSilaErrorDetails.ShowFailure(
+                    FrmVelratoErrorDetails.ShowFailure(
                         "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
                         New InvalidOperationException(ERR),
                         "FrmQaidMaly.SaveTblQaid",
@@ -279,7 +279,7 @@ Partial Public Class FrmQaidMaly
             ' The header, and the work-order state if one was set, are already written when this
             ' insert fails.
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowFailure(
+                FrmVelratoErrorDetails.ShowFailure(
                     "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
                     New InvalidOperationException(ERR),
                     "FrmQaidMaly.SaveTblQaid",

@@ -364,7 +364,7 @@ Partial Public Class FrmQaidMaly
                 ' leaves only line breaks, which Trim removes, so any other text means at least
                 ' one line failed.
                 If ERR.Trim <> "" Then
-                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmQaidMaly.BtnAddQaidRow_Click", Me, ERR, "")
+                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmQaidMaly.BtnAddQaidRow_Click", Me, ERR, "")
                     Exit Sub
                 End If
 

@@ -35,10 +35,10 @@ Partial Public Class FrmQaidMaly
 
         ' The work order is marked done before any entry row is written, so a later failure leaves
         ' it already marked.
-        If OBJ.ToDec(GarmetraAmalID.Text) <> 0 Then ERR = OBJ.SqlCommand("UPDATE TblGarmetraAmal SET GarmetraAmalState=1 WHERE GarmetraAmalID=" & OBJ.ToDec(GarmetraAmalID.Text) & " AND DocumentType=7777") : If ERR <> "" Then FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmQaidMaly.SaveQaidID", Me, ERR) : Return False
+        If OBJ.ToDec(GarmetraAmalID.Text) <> 0 Then ERR = OBJ.SqlCommand("UPDATE TblGarmetraAmal SET GarmetraAmalState=1 WHERE GarmetraAmalID=" & OBJ.ToDec(GarmetraAmalID.Text) & " AND DocumentType=7777") : If ERR <> "" Then FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmQaidMaly.SaveQaidID", Me, ERR) : Return False
 
         ERR = OBJ.AddFieldRow(SelectedTblQaidlNo, New Dictionary(Of String, Object) From {{"SaveUser", User}})
-        If ERR.Trim <> "" Then FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmQaidMaly.SaveQaidID", Me, ERR) : Return False
+        If ERR.Trim <> "" Then FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmQaidMaly.SaveQaidID", Me, ERR) : Return False
         ' The new row's ID is read back as this user's highest ID. This assumes the same user
         ' inserts nothing else in between.
         QaidMalyID.Text = OBJ.GetMaxID(SelectedTblQaidlNo, "QaidMalyID", "WHERE SaveUser=" & User)
@@ -88,11 +88,11 @@ Partial Public Class FrmQaidMaly
                 QaidRefreshCommandSnapshotAfterKnownSave()
             End If
 
-            If ERR <> "" OrElse OBJ.ToDec(QaidID.Text) = 0 Then FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmQaidMaly.SaveQaidID", Me, ERR) : Return False
+            If ERR <> "" OrElse OBJ.ToDec(QaidID.Text) = 0 Then FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmQaidMaly.SaveQaidID", Me, ERR) : Return False
 
         Else
             ERR = UpdateTblQaidNoByForm()
-            If ERR.Trim <> "" Then FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmQaidMaly.SaveQaidID", Me, ERR) : Return False
+            If ERR.Trim <> "" Then FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmQaidMaly.SaveQaidID", Me, ERR) : Return False
         End If
 
         Tarhel(1)

@@ -301,7 +301,7 @@ Partial Public Class FrmQaidMaly
         ' An empty ERR means success. Any other text is the failure detail and stops before the
         ' success message.
         If Not ERR.Trim = "" Then
-            FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmQaidMaly.BtnClearTalabyaNo_Click", Me, ERR, "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmQaidMaly.BtnClearTalabyaNo_Click", Me, ERR, "")
             Exit Sub
         End If
         XtraMessageBox.Show("تم تصفير أرقام الطلبيـــات بنجـاح", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Information)

@@ -79,7 +79,7 @@ Partial Public Class FrmQaidMaly
             TreeHakara.Dispose()
 
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", ex, "FrmQaidMaly.BarTreeHaraka_ItemClick", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", ex, "FrmQaidMaly.BarTreeHaraka_ItemClick", Me, "", "")
         End Try
     End Sub
 
@@ -114,13 +114,13 @@ Partial Public Class FrmQaidMaly
             ERR = QaidLoadLegacyLineEditors(Sql, CLng(IDNum))
 
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), "FrmQaidMaly.BareditQaid_ItemClick", Me, ERR, "")
+                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), "FrmQaidMaly.BareditQaid_ItemClick", Me, ERR, "")
             End If
 
             SkipSetIsDirty = False
 
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", ex, "FrmQaidMaly.BareditQaid_ItemClick", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", ex, "FrmQaidMaly.BareditQaid_ItemClick", Me, "", "")
         End Try
     End Sub
 
@@ -137,7 +137,7 @@ Partial Public Class FrmQaidMaly
 
             DeleteQaidRow(CLng(IDNum))
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر إكمال الحذف. أعد فتح المستند للتحقق من حالته وصلاحيتك قبل تكرار العملية.", ex, "FrmQaidMaly.BarDeleteQaid_ItemClick", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال الحذف. أعد فتح المستند للتحقق من حالته وصلاحيتك قبل تكرار العملية.", ex, "FrmQaidMaly.BarDeleteQaid_ItemClick", Me, "", "")
         End Try
     End Sub
 
@@ -299,7 +299,7 @@ Partial Public Class FrmQaidMaly
         ERR &= vbCrLf & OBJ.AddFieldRow("TblQaid", AddRow2)
 
         If ERR.Trim <> "" Then
-            FrmSilaErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), "FrmQaidMaly.QaidLastMotajara", Me, ERR, "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), "FrmQaidMaly.QaidLastMotajara", Me, ERR, "")
         End If
     End Sub
 

@@ -102,7 +102,7 @@ Partial Public Class FrmQaidMaly
         ' Trim drops the vbCrLf separators, so the failure dialog shows only when some insert
         ' returned text.
         If ERR.Trim <> "" Then
-            FrmSilaErrorDetails.ShowFailure(
+            FrmVelratoErrorDetails.ShowFailure(
                 "تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.",
                 New InvalidOperationException(ERR),
                 "FrmQaidMaly.QaidLastArbah", Me, ERR, "")

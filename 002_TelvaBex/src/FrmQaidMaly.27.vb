@@ -123,7 +123,7 @@ Partial Public Class FrmQaidMaly
 
         ' Stops before the second pass, but rows already inserted by the first pass stay stored.
         If ERR.Trim <> "" Then
-            FrmSilaErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), NameOf(FrmQaidMaly) & "." & NameOf(QaidLastMezanya), Me, ERR, "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), NameOf(FrmQaidMaly) & "." & NameOf(QaidLastMezanya), Me, ERR, "")
             Exit Sub
         End If
 
@@ -203,7 +203,7 @@ Partial Public Class FrmQaidMaly
         ERR &= vbCrLf & OBJ.AddFieldRow("TblQaid", Values2)
 
         If ERR.Trim <> "" Then
-            FrmSilaErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), NameOf(FrmQaidMaly) & "." & NameOf(QaidLastMezanya), Me, ERR, "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), NameOf(FrmQaidMaly) & "." & NameOf(QaidLastMezanya), Me, ERR, "")
         End If
     End Sub
 

@@ -45,7 +45,7 @@ Partial Public Class FrmQaidMaly
             XtraMessageBox.Show(ex.Message, "تصدير إلى سيلا",
                                 MessageBoxButtons.OK, MessageBoxIcon.Warning)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر تصدير المستند إلى إكسل.", ex,
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر تصدير المستند إلى إكسل.", ex,
                                                         "FrmQaidMaly.BtnExportSila_Click", Me,
                                                         ex.Message, MessageBoxIcon.Exclamation, "")
         End Try

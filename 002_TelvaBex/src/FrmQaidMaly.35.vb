@@ -61,7 +61,7 @@ Partial Public Class FrmQaidMaly
                 _qaidRevaluationUnknown = True
             End If
             QaidRecordNativeSaveFailure(result.ErrorCode)
-            FrmSilaErrorDetails.ShowFailure(If(_qaidRevaluationUnknown, "نتيجة حفظ القيد الافتتاحي غير مؤكدة؛ لا تكرر الحفظ قبل التحقق.", "لم يُحفظ القيد الافتتاحي. بقي مقترحه لاستكماله أو إلغائه صراحة."), New InvalidOperationException(result.ErrorCode), "FrmQaidMaly.Workflow.QaidCompleteOpeningDraft", Me, result.ErrorCode, "")
+            FrmVelratoErrorDetails.ShowFailure(If(_qaidRevaluationUnknown, "نتيجة حفظ القيد الافتتاحي غير مؤكدة؛ لا تكرر الحفظ قبل التحقق.", "لم يُحفظ القيد الافتتاحي. بقي مقترحه لاستكماله أو إلغائه صراحة."), New InvalidOperationException(result.ErrorCode), "FrmQaidMaly.Workflow.QaidCompleteOpeningDraft", Me, result.ErrorCode, "")
             Exit Sub
         End If
         _qaidRevaluationKnown = result
@@ -214,7 +214,7 @@ Partial Public Class FrmQaidMaly
                 _qaidCashSettlement = proposal
                 _qaidCashSettlementSource = sourceKey
             Catch ex As Exception
-                FrmSilaErrorDetails.ShowFailure("لم تُحفظ التسوية. راجع إعدادات حساب الخزينة والإيراد ثم أعد المحاولة.", ex, "settlement.prepare", Me, "", "")
+                FrmVelratoErrorDetails.ShowFailure("لم تُحفظ التسوية. راجع إعدادات حساب الخزينة والإيراد ثم أعد المحاولة.", ex, "settlement.prepare", Me, "", "")
                 Return False
             End Try
         End If
@@ -237,7 +237,7 @@ Partial Public Class FrmQaidMaly
         ' rechecked against current data here. Any non-empty code stops the save.
         Dim settlementRefresh = New SilaQaidFirstLineCommitService(sourceKey).RefreshCashSettlementProposal(proposalToSave)
         If settlementRefresh <> "" Then
-            FrmSilaErrorDetails.ShowFailure("لم تُحفظ التسوية. راجع إعدادات حساب الخزينة والإيراد ثم أعد المحاولة.", New InvalidOperationException(settlementRefresh), "settlement.prepare", Me, settlementRefresh, "")
+            FrmVelratoErrorDetails.ShowFailure("لم تُحفظ التسوية. راجع إعدادات حساب الخزينة والإيراد ثم أعد المحاولة.", New InvalidOperationException(settlementRefresh), "settlement.prepare", Me, settlementRefresh, "")
             Return False
         End If
         Dim result = New SilaQaidFirstLineCommitService(sourceKey).SaveCashSettlement(proposalToSave)
@@ -252,7 +252,7 @@ Partial Public Class FrmQaidMaly
             Dim failureIcon As MessageBoxIcon = If(_qaidRevaluationUnknown OrElse result.ErrorCode Like "SQL_*" OrElse result.ErrorCode = "CASH_SETTLEMENT_EXCEPTION", MessageBoxIcon.Error, MessageBoxIcon.Warning)
             QaidRecordNativeSaveFailure(result.ErrorCode)
             ' A missing code is reported as SETTLEMENT_SAVE_FAILED.
-            FrmSilaErrorDetails.ShowFailureWithSeverity(failureMessage, New InvalidOperationException(If(result.ErrorCode, "SETTLEMENT_SAVE_FAILED")), "settlement.save", Me, result.ErrorCode, failureIcon, result.CapturedReference)
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(failureMessage, New InvalidOperationException(If(result.ErrorCode, "SETTLEMENT_SAVE_FAILED")), "settlement.save", Me, result.ErrorCode, failureIcon, result.CapturedReference)
             Return False
         End If
         _qaidRevaluationKnown = result

@@ -46,7 +46,7 @@ Partial Public Class FrmQaidMaly
             ' what was stored. Other errors leave the proposal open to retry.
             If result.ErrorCode = "COMMIT_OUTCOME_UNKNOWN" Then _qaidRevaluationUnknown = True
             QaidRecordNativeSaveFailure(result.ErrorCode)
-            FrmSilaErrorDetails.ShowFailure(If(_qaidRevaluationUnknown, "نتيجة حفظ المسودة غير مؤكدة؛ لا تكررها قبل التحقق.", "لم تُحفظ مسودة التسوية. بقي مقترح الطرفين دون اعتماد."),
+            FrmVelratoErrorDetails.ShowFailure(If(_qaidRevaluationUnknown, "نتيجة حفظ المسودة غير مؤكدة؛ لا تكررها قبل التحقق.", "لم تُحفظ مسودة التسوية. بقي مقترح الطرفين دون اعتماد."),
                                             New InvalidOperationException(result.ErrorCode),
                                             "FrmQaidMaly.Workflow.QaidCompleteSingleSettlementProposal", Me, result.ErrorCode, "")
             Return False

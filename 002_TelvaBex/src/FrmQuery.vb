@@ -100,7 +100,7 @@ Public Class FrmQuery
             ' A non-empty ERR means the outcome is unknown, not that nothing changed. That is why
             ' the message asks for a re-read before retrying.
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة." & If(backupWarning = "", "", vbCrLf & backupWarning), ERR, NameOf(FrmQuery) & ".ExecuteCurrentQuery", Me, MessageBoxIcon.Warning)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة." & If(backupWarning = "", "", vbCrLf & backupWarning), ERR, NameOf(FrmQuery) & ".ExecuteCurrentQuery", Me, MessageBoxIcon.Warning)
             Else
                 XtraMessageBox.Show("تم تنفيذ الاستعلام." & If(backupWarning = "", "", vbCrLf & backupWarning), "Query", MessageBoxButtons.OK, If(backupWarning = "", MessageBoxIcon.Information, MessageBoxIcon.Warning))
             End If
@@ -111,7 +111,7 @@ Public Class FrmQuery
             BtnExport.Enabled = False
             ERR = OBJ.FillDataGrid(GridControl1, Query, True)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, NameOf(FrmQuery) & ".ExecuteCurrentQuery", Me, MessageBoxIcon.Warning)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, NameOf(FrmQuery) & ".ExecuteCurrentQuery", Me, MessageBoxIcon.Warning)
             Else
                 ApplyGridResultFormatting()
                 BtnExport.Enabled = GridView1.RowCount > 0
@@ -356,7 +356,7 @@ Public Class FrmQuery
                 End If
                 XtraMessageBox.Show("تم تصدير البيانات بنجاح.", "Export", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Catch ex As Exception
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmQuery.ExportGridData", Me, ex.Message, MessageBoxIcon.Warning, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmQuery.ExportGridData", Me, ex.Message, MessageBoxIcon.Warning, "")
             Finally
                 Cursor = Cursors.Default
             End Try

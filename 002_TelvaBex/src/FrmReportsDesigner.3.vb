@@ -133,7 +133,7 @@ Partial Public Class FrmReportsDesigner
         Try
             SaveCurrentReportSilently()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("خطأ أثناء الحفظ التلقائي.", ex, "FrmReportsDesigner.FrmReportsDesigner_FormClosing", Me, "خطأ أثناء الحفظ التلقائي: " & ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("خطأ أثناء الحفظ التلقائي.", ex, "FrmReportsDesigner.FrmReportsDesigner_FormClosing", Me, "خطأ أثناء الحفظ التلقائي: " & ex.Message, MessageBoxIcon.Error, "")
             Return
         End Try
         _closingByCode = True
@@ -143,7 +143,7 @@ Partial Public Class FrmReportsDesigner
         Try
             SaveCurrentReportSilently()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("خطأ أثناء الحفظ.", ex, "FrmReportsDesigner.BarSaveReport_ItemClick", Me, "خطأ أثناء الحفظ: " & ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("خطأ أثناء الحفظ.", ex, "FrmReportsDesigner.BarSaveReport_ItemClick", Me, "خطأ أثناء الحفظ: " & ex.Message, MessageBoxIcon.Error, "")
         End Try
     End Sub
     Private Sub BarDeleteReport_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarDeleteReport.ItemClick
@@ -223,7 +223,7 @@ Partial Public Class FrmReportsDesigner
 
             XtraMessageBox.Show("تم تحميل تصميم الدفتر: " & sourceBookName & " بنجاح ✅", "تم", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("حدث خطأ أثناء نسخ التصميم.", ex, "FrmReportsDesigner.BaCopyReport_ItemClick", Me, "حدث خطأ أثناء نسخ التصميم: " & ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("حدث خطأ أثناء نسخ التصميم.", ex, "FrmReportsDesigner.BaCopyReport_ItemClick", Me, "حدث خطأ أثناء نسخ التصميم: " & ex.Message, MessageBoxIcon.Error, "")
         End Try
     End Sub
 
@@ -421,7 +421,7 @@ Partial Public Class FrmReportsDesigner
                 XtraMessageBox.Show("تم حفظ تصميم التقرير في ملف XML بنجاح ✅", "تم", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End Using
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("حدث خطأ أثناء حفظ التصميم.", ex, "FrmReportsDesigner.SavaAsXML_ItemClick", Me, "حدث خطأ أثناء حفظ التصميم: " & ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("حدث خطأ أثناء حفظ التصميم.", ex, "FrmReportsDesigner.SavaAsXML_ItemClick", Me, "حدث خطأ أثناء حفظ التصميم: " & ex.Message, MessageBoxIcon.Error, "")
         End Try
     End Sub
 
@@ -478,7 +478,7 @@ Partial Public Class FrmReportsDesigner
                 XtraMessageBox.Show("تم تحميل تصميم التقرير من ملف XML بنجاح ✅", "تم", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End Using
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("حدث خطأ أثناء تحميل ملف التصميم.", ex, "FrmReportsDesigner.ImportFromXML_ItemClick", Me, "حدث خطأ أثناء تحميل ملف التصميم: " & ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("حدث خطأ أثناء تحميل ملف التصميم.", ex, "FrmReportsDesigner.ImportFromXML_ItemClick", Me, "حدث خطأ أثناء تحميل ملف التصميم: " & ex.Message, MessageBoxIcon.Error, "")
         End Try
     End Sub
 

@@ -275,7 +275,7 @@ Public Class FrmRfqCompare
                 candidates = SilaRfqService.SupplierCandidates(con, Nothing)
             End Using
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر قراءة الموردين.", ex, "FrmRfqCompare.AddSupplier", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر قراءة الموردين.", ex, "FrmRfqCompare.AddSupplier", Me, "", "")
             Return
         End Try
         ' The loop runs backwards because RemoveAt shifts the rows that follow the removed one.
@@ -320,7 +320,7 @@ Public Class FrmRfqCompare
                 roots = SilaRfqService.SupplierRoots(con, Nothing)
             End Using
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر قراءة جذور حسابات الموردين.", ex, "FrmRfqCompare.PickSupplier", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر قراءة جذور حسابات الموردين.", ex, "FrmRfqCompare.PickSupplier", Me, "", "")
             Return Nothing
         End Try
         If roots.Length = 0 Then
@@ -368,7 +368,7 @@ Public Class FrmRfqCompare
                 End Using
             End Using
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر إضافة المورد.", ex, "FrmRfqCompare.AddSupplier", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر إضافة المورد.", ex, "FrmRfqCompare.AddSupplier", Me, "", "")
             Return
         End Try
         _quotes.Add(New SilaRfqSupplierQuote With {
@@ -400,7 +400,7 @@ Public Class FrmRfqCompare
                 End Using
             End Using
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر حذف المورد.", ex, "FrmRfqCompare.RemoveSupplier", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر حذف المورد.", ex, "FrmRfqCompare.RemoveSupplier", Me, "", "")
             Return
         End Try
         ' The rebind clears ChosenID on every line that pointed at the removed supplier.
@@ -433,7 +433,7 @@ Public Class FrmRfqCompare
             UpdateStatus()
             Return True
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر حفظ العروض.", ex, "FrmRfqCompare.SaveQuotes", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر حفظ العروض.", ex, "FrmRfqCompare.SaveQuotes", Me, "", "")
             Return False
         End Try
     End Function
@@ -509,7 +509,7 @@ Public Class FrmRfqCompare
                     VelratoBranchScope.BookCondition("BranchID"))
             End Using
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر قراءة دفاتر أوامر الشراء.", ex, "FrmRfqCompare.Generate", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر قراءة دفاتر أوامر الشراء.", ex, "FrmRfqCompare.Generate", Me, "", "")
             Return
         End Try
         If orderBooks.Count = 0 Then
@@ -575,7 +575,7 @@ Public Class FrmRfqCompare
             DialogResult = DialogResult.OK
             Close()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر توليد أوامر الشراء؛ لم يُحفظ شيء.", ex, "FrmRfqCompare.Generate", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر توليد أوامر الشراء؛ لم يُحفظ شيء.", ex, "FrmRfqCompare.Generate", Me, "", "")
         End Try
     End Sub
 
@@ -624,7 +624,7 @@ Public Class FrmRfqCompare
                 "طلب عرض أسعار للمورد [ " & supplierName.Replace(",", " ").Replace("'", " ") &
                 " ] من الطلب رقم [ " & header.DocumentNo & " ]")
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailure("تعذر تجهيز طلب العرض للمورد.", ex, "FrmRfqCompare.RfqRequest", Me, "", "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر تجهيز طلب العرض للمورد.", ex, "FrmRfqCompare.RfqRequest", Me, "", "")
         End Try
     End Sub
 

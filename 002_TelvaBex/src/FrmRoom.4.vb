@@ -169,7 +169,7 @@ ORDER BY ItemID;
             If IsDisposed Then
                 Exit Sub
             End If
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر تحميل قائمة الغرف.", ex, "FrmRoom.FillGrid", Me, "تعذر تحميل قائمة الغرف" & vbCrLf & ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر تحميل قائمة الغرف.", ex, "FrmRoom.FillGrid", Me, "تعذر تحميل قائمة الغرف" & vbCrLf & ex.Message, MessageBoxIcon.Error, "")
             Exit Sub
         End Try
         If FillVersion <> _fillGridVersion OrElse IsDisposed Then Exit Sub

@@ -191,7 +191,7 @@ Partial Public Class FrmRoomHajeHaraka
         Catch ex As Exception
             ' Any failure above, including an empty FromDate or an invalid day, is reported here
             ' instead of crashing the grid.
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmRoomHajeHaraka.GridView1_DoubleClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmRoomHajeHaraka.GridView1_DoubleClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 

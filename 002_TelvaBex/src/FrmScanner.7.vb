@@ -380,7 +380,7 @@ Partial Public Class FrmScanner
     End Sub
 
     Private Sub ShowError(ex As Exception)
-        FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmScanner.ShowError", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+        FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmScanner.ShowError", Me, ex.Message, MessageBoxIcon.Exclamation, "")
     End Sub
 
     Private Sub RecordAudioClicked(sender As Object, e As EventArgs) Handles BtnRecordAudio.Click

@@ -201,7 +201,7 @@ Public Class FrmScheduler
             End If
 
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                 ex,
                 NameOf(FrmScheduler) & "." & NameOf(SchedulerControl1_MouseDoubleClick),

@@ -667,7 +667,7 @@ Public Class FrmSearchAlkhadamat
         Catch ex As Exception
             Query = ""
             WorkflowGuidance.Text = "تعذر تحميل خدمات القسم. أعد اختيار القسم للمحاولة مجدداً."
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر تحميل خدمات القسم.", ex,
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر تحميل خدمات القسم.", ex,
                                                         "FrmSearchAlkhadamat.LoadServices",
                                                         Me, "تعذر تحميل خدمات القسم: " & ex.Message,
                                                         MessageBoxIcon.Warning, "")

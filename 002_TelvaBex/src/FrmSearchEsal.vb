@@ -474,7 +474,7 @@ Public Class FrmSearchEsal
             End If
             Me.Close()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmSearchEsal.GridView1_DoubleClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmSearchEsal.GridView1_DoubleClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 
@@ -495,7 +495,7 @@ Public Class FrmSearchEsal
             End If
             Me.Close()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmSearchEsal.GridView1_KeyDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmSearchEsal.GridView1_KeyDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 
@@ -756,7 +756,7 @@ Public Class FrmSearchEsal
             ' Failures from a cancelled or superseded request, or after the form is gone, are
             ' swallowed. Only the current request's real errors reach the user.
             If ct.IsCancellationRequested OrElse requestVersionNow <> _fillGridRequestVersion OrElse IsDisposed OrElse Disposing OrElse FrmSearchEsal.IsCancellationFailure(ex) Then Exit Sub
-            FrmSilaErrorDetails.ShowFailureWithSeverity("خطأ أثناء تحميل الإيصالات.", ex, "FrmSearchEsal.FillGrid", Me, "خطأ أثناء تحميل الإيصالات: " & ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("خطأ أثناء تحميل الإيصالات.", ex, "FrmSearchEsal.FillGrid", Me, "خطأ أثناء تحميل الإيصالات: " & ex.Message, MessageBoxIcon.Exclamation, "")
             Exit Sub
         End Try
 

@@ -159,7 +159,7 @@ Public Class FrmSearchFatKhedma
                 btn_view_item.Enabled = (OBJ.ToDec(EnterNo, Nothing) = 0)
                 GridControl1.DataSource = fats
             Catch ex As Exception
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر تحميل فواتير الخدمات.", ex, "FrmSearchFatKhedma.Fill_GridView", Me, "تعذر تحميل فواتير الخدمات." & vbCrLf & ex.Message, MessageBoxIcon.Warning, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر تحميل فواتير الخدمات.", ex, "FrmSearchFatKhedma.Fill_GridView", Me, "تعذر تحميل فواتير الخدمات." & vbCrLf & ex.Message, MessageBoxIcon.Warning, "")
             End Try
         End If
     End Sub
@@ -210,7 +210,7 @@ Public Class FrmSearchFatKhedma
             ' A Nothing argument is treated as Enter by GridView1_KeyDown.
             GridView1_KeyDown(Nothing, Nothing)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmSearchFatKhedma.GridView1_DoubleClick", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmSearchFatKhedma.GridView1_DoubleClick", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 

@@ -129,7 +129,7 @@ Partial Public Class FrmSearchItem
                     {"SaveUser", User}
                     })
                 If ERR.Trim <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure(
+                    FrmVelratoErrorDetails.ShowOpaqueFailure(
                         "تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
                         "لم يتم حفظ السجل" & ControlChars.NewLine & ERR.Trim,
                         "FrmSearchItem.BarAddToFatoraTempShra_ItemClick",
@@ -154,7 +154,7 @@ Partial Public Class FrmSearchItem
                     {"Del", 0}
                     })
                 If ERR.Trim <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure(
+                    FrmVelratoErrorDetails.ShowOpaqueFailure(
                         "تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
                         "لم يتم حفظ السجل" & ControlChars.NewLine & ERR.Trim,
                         "FrmSearchItem.BarAddToFatoraTempShra_ItemClick",
@@ -240,7 +240,7 @@ Partial Public Class FrmSearchItem
             End If
 
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                 ex,
                 "FrmSearchItem.BarAddToFatoraTempShra_ItemClick",
@@ -306,7 +306,7 @@ Partial Public Class FrmSearchItem
                 XtraMessageBox.Show("عذرأ... ليـس لديك الصلاحيـات الازمـة!", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                 ex,
                 "FrmSearchItem.BarShowItemPrice_ItemClick",

@@ -72,7 +72,7 @@ Partial Public Class FrmSearchItem
             FrmQuick.ShowDialog(Me)
             FrmQuick.Dispose()
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmSearchItem.BarBarcodeCreator_ItemClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmSearchItem.BarBarcodeCreator_ItemClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
     Private Sub BarShowItemFolder_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarShowItemFolder.ItemClick
@@ -120,7 +120,7 @@ Partial Public Class FrmSearchItem
 
             Process.Start(ItemID1, "")
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmSearchItem.BarShowItemFolder_ItemClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmSearchItem.BarShowItemFolder_ItemClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
     Private Sub BarShowItemArsheef_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarShowItemArsheef.ItemClick
@@ -133,7 +133,7 @@ Partial Public Class FrmSearchItem
             Dim ProductID As Object = OBJ.ToDec(_ItemID)
             SilaArchiveLauncher.Open(Me, OBJ.ToDec(88888888), ProductID, "بيانات صنـف", "item", False, "إضـافـة مـسـتند | " & ItemName.Text)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmSearchItem.BarShowItemArsheef_ItemClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmSearchItem.BarShowItemArsheef_ItemClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
     Private Sub GridView1_RowStyle(ByVal sender As Object, ByVal e As DevExpress.XtraGrid.Views.Grid.RowStyleEventArgs) Handles GridView1.RowStyle

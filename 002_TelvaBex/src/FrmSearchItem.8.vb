@@ -156,7 +156,7 @@ Partial Public Class FrmSearchItem
             GridControl1.DataSource = Nothing
             GridControl2.DataSource = Nothing
             GridControl3.DataSource = Nothing
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "حدث خطأ أثناء تحميل البيانات.", ex, "FrmSearchItem.FillGrid", Me,
                 "حدث خطأ أثناء تحميل البيانات: " & ex.Message, MessageBoxIcon.Error, "")
         End Try

@@ -169,7 +169,7 @@ Partial Public Class FrmSearchTree
         Catch ex As ObjectDisposedException
         Catch ex As Exception
             If Not IsFormUnavailable() Then
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", _
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", _
                     ex, "FrmSearchTree.SubLedgerControl_EditValueChanged", Me, ex.Message, _
                     MessageBoxIcon.Exclamation, "")
             End If

@@ -57,7 +57,7 @@ Partial Public Class FrmSetting
                              permitClause &
                              " WHERE ISNULL(ProgGroupNo,0)=0", False)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.SaveOrderWorkflowGlobalValue", Me, MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.SaveOrderWorkflowGlobalValue", Me, MessageBoxIcon.Warning)
             Return False
         End If
         ' The invoice sheets are written in a separate statement. By the time it can fail, the
@@ -72,7 +72,7 @@ Partial Public Class FrmSetting
                                  VelratoOrderWorkflowSettings.PermitInvoiceBookValueSql(issueBook, 1) &
                                  " WHERE ISNULL(ProgGroupNo,0)=0", False)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.SaveOrderWorkflowGlobalValue", Me, MessageBoxIcon.Warning)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.SaveOrderWorkflowGlobalValue", Me, MessageBoxIcon.Warning)
                 Return False
             End If
         End If
@@ -95,7 +95,7 @@ Partial Public Class FrmSetting
                                  ", OrderProductionCreditTree=" & productionCreditSql &
                                  " WHERE ISNULL(ProgGroupNo,0)=0", False)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.SaveOrderWorkflowGlobalValue", Me, MessageBoxIcon.Warning)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.SaveOrderWorkflowGlobalValue", Me, MessageBoxIcon.Warning)
                 Return False
             End If
         End If
@@ -184,7 +184,7 @@ Partial Public Class FrmSetting
         ERR = OBJ.SqlCommand("UPDATE TblProgSetting SET HideTreeMelsavel=" & If(HideTreeMelsavel.IsOn, 1, 0) &
                              " WHERE ISNULL(ProgGroupNo,0)<>0 AND ISNULL(HideTreeMelsavel,0)<>" & If(HideTreeMelsavel.IsOn, 1, 0), False)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.SaveHideTreeMelsavelForAllGroups", Me, MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.SaveHideTreeMelsavelForAllGroups", Me, MessageBoxIcon.Warning)
             Return False
         End If
         Return True
@@ -212,7 +212,7 @@ Partial Public Class FrmSetting
                              choice.ToString(System.Globalization.CultureInfo.InvariantCulture),
                              False)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
                                                   ERR,
                                                   "FrmSetting.SaveClassicShellGlobalValue",
                                                   Me,
@@ -245,7 +245,7 @@ Partial Public Class FrmSetting
         ERR = OBJ.SqlCommand("UPDATE TblProgSetting SET DocumentClassificationEnabled=" & If(DocumentClassificationToggle.IsOn, 1, 0) &
                              " WHERE ISNULL(ProgGroupNo,0)=0", False)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.SaveDocumentClassificationGlobalValue", Me, MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.SaveDocumentClassificationGlobalValue", Me, MessageBoxIcon.Warning)
             Return False
         End If
         Return True
@@ -257,7 +257,7 @@ Partial Public Class FrmSetting
         Dim enabled = If(UseBranchesToggle.IsOn, 1, 0)
         ERR = OBJ.SqlCommand("UPDATE TblProgSetting SET UseBranches=" & enabled & " WHERE ISNULL(ProgGroupNo,0)=0", False)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.SaveBranchesGlobalValue", Me, MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.SaveBranchesGlobalValue", Me, MessageBoxIcon.Warning)
             Return False
         End If
         ' The stored value is read back after the write, because an UPDATE matching no row reports
@@ -290,7 +290,7 @@ Partial Public Class FrmSetting
         Dim enabled = If(UseCostCentersToggle.IsOn, 1, 0)
         ERR = OBJ.SqlCommand("UPDATE TblProgSetting SET UseCostCenters=" & enabled & " WHERE ISNULL(ProgGroupNo,0)=0", False)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.SaveCostCentersGlobalValue", Me, MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.SaveCostCentersGlobalValue", Me, MessageBoxIcon.Warning)
             Return False
         End If
         ' Read-back check, same as for branches.
@@ -332,7 +332,7 @@ Partial Public Class FrmSetting
         ERR = OBJ.SqlCommand("UPDATE TblProgSetting SET ManufacturingEffectiveCorrection=" & enabled &
                              " WHERE ISNULL(ProgGroupNo,0)=0", False)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.SaveManufacturingCorrectionGlobalValue", Me, MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.SaveManufacturingCorrectionGlobalValue", Me, MessageBoxIcon.Warning)
             Return False
         End If
         ' Read-back check, same as for branches.

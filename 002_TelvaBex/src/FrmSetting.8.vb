@@ -53,13 +53,13 @@ Partial Public Class FrmSetting
         If targetSettingID <> 0 Then
             ERR = OBJ.UpdateRowByQuery("SELECT * FROM TblProgSetting WHERE IDNumber=" & targetSettingID.ToString(System.Globalization.CultureInfo.InvariantCulture), Me)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.btn_save_Click", Me, MessageBoxIcon.Exclamation)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.btn_save_Click", Me, MessageBoxIcon.Exclamation)
                 Exit Sub
             End If
         Else
             ERR = OBJ.AddNewRowByTableName("TblProgSetting", Me, False, Nothing)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.btn_save_Click", Me, MessageBoxIcon.Exclamation)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.btn_save_Click", Me, MessageBoxIcon.Exclamation)
                 Exit Sub
             End If
         End If
@@ -301,7 +301,7 @@ Partial Public Class FrmSetting
             If XtraMessageBox.Show("هل تريد تأكـيـد إيـقـاف تـشـغـيـل الـمـنـظـومـة ؟", "الأمـان", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button2) <> Windows.Forms.DialogResult.No Then
                 ERR = OBJ.SqlCommand("UPDATE TblProgSetting SET ProgLogOut=1", False)
                 If ERR <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.btn_stop_prog_Click", Me, MessageBoxIcon.Exclamation)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.btn_stop_prog_Click", Me, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If
                 XtraMessageBox.Show("تم إيقاف المنظومة. لا يدخل غير مشرف النظام حتى تضغط «تشغيل المنظومة».", "الأمـان", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -310,7 +310,7 @@ Partial Public Class FrmSetting
             If XtraMessageBox.Show("هل تريد تأكـيـد تـشـغـيـل الـمـنـظـومـة ؟", "الأمـان", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button2) <> Windows.Forms.DialogResult.No Then
                 ERR = OBJ.SqlCommand("UPDATE TblProgSetting SET ProgLogOut=0", False)
                 If ERR <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.btn_stop_prog_Click", Me, MessageBoxIcon.Exclamation)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.btn_stop_prog_Click", Me, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If
                 XtraMessageBox.Show("تم تشغيل المنظومة.", "الأمـان", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -323,7 +323,7 @@ Partial Public Class FrmSetting
         ' Arabic text as Unicode. The note is written to every settings row.
         ERR = OBJ.SqlCommand("UPDATE TblProgSetting SET AdminNote=N'" & txt_msg.Text.Trim.Replace("'", "''") & "'", False)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.btn_message_Click", Me, MessageBoxIcon.Exclamation)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSetting.btn_message_Click", Me, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
         XtraMessageBox.Show("تم حفظ رسالة المشرف. تظهر للمستخدمين أثناء إيقاف المنظومة.", "الأمـان", MessageBoxButtons.OK, MessageBoxIcon.Information)

@@ -440,7 +440,7 @@ Partial Public Class FrmSheet
             ' A non-blank ERR means the write failed or its outcome is unknown. The user is told
             ' to reread the record before retrying, and no history entry or refresh happens.
             If ERR.Trim <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure(
+                FrmVelratoErrorDetails.ShowOpaqueFailure(
                         "تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
                         "لم يتم حفظ السجل بشكل صحيح" & ControlChars.NewLine & ERR,
                         "FrmSheet.BtnAddItemGroup_Click",
@@ -463,7 +463,7 @@ Partial Public Class FrmSheet
         Catch ex As Exception
             ' Any exception in the flow is shown as a warning instead of propagating. Steps
             ' already done, such as the database write, are not rolled back.
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                 ex,
                 "FrmSheet.BtnAddItemGroup_Click",

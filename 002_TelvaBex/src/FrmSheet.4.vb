@@ -189,7 +189,7 @@ Partial Public Class FrmSheet
             plan = VelratoDocumentNumbering.PlanDefaultPrefixes(TelvaBexModule.OBJ.SQLconn.ConnectionString)
         Catch ex As Exception
             ' The outcome is unknown, so the user is told to reread before retrying.
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ex.Message, "FrmSheet.BtnPrefixAll_Click", Me, MessageBoxIcon.Error)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ex.Message, "FrmSheet.BtnPrefixAll_Click", Me, MessageBoxIcon.Error)
             Return
         End Try
         If plan Is Nothing OrElse plan.Count = 0 Then
@@ -206,7 +206,7 @@ Partial Public Class FrmSheet
         Try
             VelratoDocumentNumbering.ApplyDefaultPrefixes(TelvaBexModule.OBJ.SQLconn.ConnectionString, CLng(TelvaBexModule.OBJ.ToDec(TelvaBexModule.User, Nothing)))
         Catch ex2 As Exception
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ex2.Message, "FrmSheet.BtnPrefixAll_Click", Me, MessageBoxIcon.Error)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ex2.Message, "FrmSheet.BtnPrefixAll_Click", Me, MessageBoxIcon.Error)
             Return
         End Try
         ' The history records the planned count, not a count returned by the apply step.
@@ -234,7 +234,7 @@ Partial Public Class FrmSheet
         Catch ex As InvalidOperationException
             XtraMessageBox.Show(ex.Message, "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         Catch ex2 As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر نسخ الدفتر. تحقق من البيانات ثم أعد المحاولة.", ex2, "FrmSheet.BtnCopySheet_Click", Me, ex2.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر نسخ الدفتر. تحقق من البيانات ثم أعد المحاولة.", ex2, "FrmSheet.BtnCopySheet_Click", Me, ex2.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 

@@ -120,7 +120,7 @@ Partial Public Class FrmSheet
         Catch invalidOpEx As InvalidOperationException
             XtraMessageBox.Show(Me, invalidOpEx.Message, "نقل الدفاتر", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر نقل الدفاتر ولم يتغير شيء. أعد المحاولة.",
                 ex,
                 "FrmSheet.BtnMoveBooks_Click",
@@ -207,7 +207,7 @@ Partial Public Class FrmSheet
         End Using
         ' The error is shown, but the steps below still run so the dependent editors and previews
         ' are refreshed.
-        If ERR <> "" Then FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSheet.SheetID_KeyDown", Me, MessageBoxIcon.Error)
+        If ERR <> "" Then FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSheet.SheetID_KeyDown", Me, MessageBoxIcon.Error)
 
         FillSheetAccountNames()
         SyncVoucherAccountEditors()

@@ -309,7 +309,7 @@ ORDER BY DocumentKind, DocumentNo DESC"
             ' does not raise repeated dialogs.
             If Not HospitalMovementSchemaWarningShown Then
                 HospitalMovementSchemaWarningShown = True
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر قراءة حركة المستشفى للوردية.", ex, "FrmShiftAnalysis.GetHospitalMovementData", Me,
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر قراءة حركة المستشفى للوردية.", ex, "FrmShiftAnalysis.GetHospitalMovementData", Me,
                                                            "تعذر قراءة حركة المستشفى للوردية: " & ex.Message,
                                                            MessageBoxIcon.Exclamation, "")
             End If

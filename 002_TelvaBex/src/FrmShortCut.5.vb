@@ -113,7 +113,7 @@ Partial Public Class FrmShortCut
                     ERR = OBJ.ReplaceFieldRow("TblShortCut", "ButtonName", ButtonName,
                                               New Dictionary(Of String, Object) From {{"ButtonName", ButtonName}, {"ItemID", ItemID}}, True)
                     If ERR <> "" Then
-                            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ الإختصار" & vbNewLine & ERR.Trim, "FrmShortCut.SimpleButton_Click", Me, MessageBoxIcon.Error)
+                            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ الإختصار" & vbNewLine & ERR.Trim, "FrmShortCut.SimpleButton_Click", Me, MessageBoxIcon.Error)
                     End If
                     ' Reloads even after an error, so the buttons show what is actually stored.
                     FillButton(TabControl1)
@@ -267,7 +267,7 @@ Partial Public Class FrmShortCut
                 Await RefreshHomeAssistantStatesAsync(LoadVersion)
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmShortCut.FillButton", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmShortCut.FillButton", Me, ex.Message, MessageBoxIcon.Warning, "")
         Finally
             IsLoadingShortcuts = False
             Me.UseWaitCursor = False

@@ -75,7 +75,7 @@ Partial Public Class FrmShortCut
 
             Return True
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmShortCut.ProcessNextShortcutClickAsync", Me, ex.Message, MessageBoxIcon.Warning, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmShortCut.ProcessNextShortcutClickAsync", Me, ex.Message, MessageBoxIcon.Warning, "")
             Return False
         Finally
             _processingShortcutContext = Nothing

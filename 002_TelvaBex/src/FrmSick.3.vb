@@ -160,7 +160,7 @@ Partial Public Class FrmSick
         If ERR <> "" Then
             TreeID.Text = OBJ.ToDec(TreeDr("TreeID_HospitalOutsideEiada"))
             OBJ.SqlCommand("UPDATE TblSick SET TreeID=" & OBJ.ToDec(TreeID.Text) & " WHERE SickNo=" & OBJ.ToDec(SickNo.Text))
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSick.add_tree_num", Me, MessageBoxIcon.Warning)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSick.add_tree_num", Me, MessageBoxIcon.Warning)
         Else
             ' The new id is read back as the highest one under this parent saved by this user.
             TreeID.Text = OBJ.GetMaxID("TblTree", "TreeID", " WHERE TreeParentID=" & OBJ.ToDec(ParentTreeID) & " AND SaveUser=" & OBJ.ToDec(User))

@@ -37,7 +37,7 @@ Partial Public Class FrmSickEwa
             SetUserHistory(0, enterNoValue, "طباعة ملف إيواء",
                            "معاينة ملف الإيواء رقم [ " & enterNoValue & " ]  عند الساعة: " & Now() & " ")
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmSickEwa.BtnPrintFile_Click", Me, ex.Message(), MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmSickEwa.BtnPrintFile_Click", Me, ex.Message(), MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 

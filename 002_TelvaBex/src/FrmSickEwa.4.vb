@@ -75,7 +75,7 @@ Partial Public Class FrmSickEwa
 
             OBJ.SqlCommand("UPDATE TblSick SET TreeID=" & OBJ.ToDec(TreeID.Text, Nothing) & " WHERE SickNo=" & OBJ.ToDec(SickNo.Text, Nothing), False)
 
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSickEwa.add_tree_num", Me, MessageBoxIcon.Exclamation)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSickEwa.add_tree_num", Me, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
     End Sub

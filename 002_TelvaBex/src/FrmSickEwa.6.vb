@@ -38,7 +38,7 @@ Partial Public Class FrmSickEwa
             SetUserHistory(0, OBJ.ToDec(EnterNo.Text), "طباعة كشف دخول", "طباعة كشف دخول رقم [ " & OBJ.ToDec(EnterNo.Text) & " ]  عند الساعة: " & Now & " ")
 
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmSickEwa.btn_file_enter_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmSickEwa.btn_file_enter_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
 
     End Sub
@@ -122,7 +122,7 @@ Partial Public Class FrmSickEwa
         ERR = OBJ.AddOrRemoveFromCmb("TblAlqesm", "IDNumber", "AlqesmName", alqesm_name, e, True)
         ' A blank ERR means the combo add or remove succeeded.
         If ERR.Trim <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSickEwa.alqesm_KeyDown", Me, MessageBoxIcon.Exclamation)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmSickEwa.alqesm_KeyDown", Me, MessageBoxIcon.Exclamation)
         End If
     End Sub
 
@@ -159,7 +159,7 @@ Partial Public Class FrmSickEwa
                 End If
 
             Catch ex As Exception
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmSickEwa.SickNo_KeyDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmSickEwa.SickNo_KeyDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
             End Try
 
         End If
@@ -226,7 +226,7 @@ Partial Public Class FrmSickEwa
                 UpdateAdmissionStatusLine()
 
             Catch ex As Exception
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmSickEwa.EnterNo_KeyDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmSickEwa.EnterNo_KeyDown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
             End Try
 
         End If

@@ -92,7 +92,7 @@ Partial Public Class FrmSickFatora
                 My.Forms.FrmReport.ShowDialog()
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, NameOf(FrmSickFatora) & "." & NameOf(BtnPrint_lab_result_MouseDown), Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, NameOf(FrmSickFatora) & "." & NameOf(BtnPrint_lab_result_MouseDown), Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 

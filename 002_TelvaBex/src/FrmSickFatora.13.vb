@@ -436,7 +436,7 @@ Partial Public Class FrmSickFatora
             While khedmaDt.Rows.Count > startRowIndex
                 khedmaDt.Rows.RemoveAt(khedmaDt.Rows.Count - 1)
             End While
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إضافة جميع الخدمات المختارة.",
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إضافة جميع الخدمات المختارة.",
                                                        addError,
                                                        "FrmSickFatora.btn_search_khedma_Click",
                                                        Me,

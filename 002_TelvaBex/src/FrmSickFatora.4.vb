@@ -268,7 +268,7 @@ Partial Public Class FrmSickFatora
         Catch ex As Exception
             ' Printing the labels is auxiliary: a printing problem is reported
             ' as a message instead of interrupting the receipt flow.
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "لم تُطبع ملصقات عينات المختبر.", ex,
                 "FrmSickFatora.PrintLaboratoryLabelsAfterReceipt", Me,
                 "لم تُطبع ملصقات عينات المختبر: " & ex.Message, MessageBoxIcon.Information, "")
@@ -440,7 +440,7 @@ Partial Public Class FrmSickFatora
                 archive.ShowDialog(Me)
             End Using
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر فتح أرشيف الخدمة المحددة.", ex, "FrmSickFatora.BtnServiceArchive_Click", Me, "تعذر فتح أرشيف الخدمة المحددة." & Environment.NewLine & ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر فتح أرشيف الخدمة المحددة.", ex, "FrmSickFatora.BtnServiceArchive_Click", Me, "تعذر فتح أرشيف الخدمة المحددة." & Environment.NewLine & ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 

@@ -62,7 +62,7 @@ Partial Public Class FrmSickFatora
         Try
             LabResultPrinting.PreviewGroupedReadOnly(MedicalClinicalSql.ConnectionString(), reportId, MedicalClinicalSql.UserNo(), Me)
         Catch printError As InvalidOperationException
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.",
                 printError,
                 "FrmSickFatora.ShowApprovedLabResults",

@@ -25,7 +25,7 @@ Partial Public Class FrmSickFatora
             Catch ex As Exception
                 ' This catches both the load failure and the two checks above. Any of them aborts
                 ' the save before a field is validated.
-                FrmSilaErrorDetails.ShowFailureWithSeverity(VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات."), ex, "FrmSickFatora.SaveInvoiceCore", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity(VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات."), ex, "FrmSickFatora.SaveInvoiceCore", Me, ex.Message, MessageBoxIcon.Exclamation, "")
                 Exit Sub
             End Try
         End If
@@ -204,7 +204,7 @@ Partial Public Class FrmSickFatora
                 End If
                 If Err = "" Then Err = MarkAdmissionRoomChargeHeader()
                 If Err <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
                     Exit Sub
                 End If
 
@@ -296,7 +296,7 @@ Partial Public Class FrmSickFatora
                 ' Err here still holds the result of the DELETE at 181. A failing line insert
                 ' throws from inside the loop instead of setting Err.
                 If Err.Trim <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
                     Exit Sub
                 End If
 
@@ -307,7 +307,7 @@ Partial Public Class FrmSickFatora
                     Err = esalIdentity.ErrorMessage
 
                     If Err <> "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
                         Exit Sub
                     Else
                         esal_no.Text = esalIdentity.Identity
@@ -319,7 +319,7 @@ Partial Public Class FrmSickFatora
                     Dim qaidIdentity As VelratoIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblQaidNo", "QaidID", OBJ.ToDec(User, vbNullString), txtq_)
                     Err = qaidIdentity.ErrorMessage
                     If Err <> "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
                         Exit Sub
                     Else
                         QaidID.Text = qaidIdentity.Identity
@@ -509,7 +509,7 @@ Partial Public Class FrmSickFatora
                     End If
 
                     If Err.Trim <> "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
                         Exit Sub
                     End If
 
@@ -600,7 +600,7 @@ Partial Public Class FrmSickFatora
                     Next
 
                     If Err.Trim <> "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
                         Exit Sub
                     End If
 
@@ -613,7 +613,7 @@ Partial Public Class FrmSickFatora
                             Err = esalIdentity.ErrorMessage
 
                             If Err <> "" Then
-                                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
+                                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
                                 Exit Sub
                             Else
                                 esal_no.Text = esalIdentity.Identity
@@ -624,7 +624,7 @@ Partial Public Class FrmSickFatora
                             Dim qaidIdentity As VelratoIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblQaidNo", "QaidID", OBJ.ToDec(User, vbNullString), txtq_)
                             Err = qaidIdentity.ErrorMessage
                             If Err <> "" Then
-                                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
+                                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
                                 Exit Sub
                             Else
                                 QaidID.Text = qaidIdentity.Identity
@@ -645,7 +645,7 @@ Partial Public Class FrmSickFatora
                                 Dim qaidIdentity As VelratoIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblQaidNo", "QaidID", OBJ.ToDec(User, vbNullString), txtq_)
                                 Err = qaidIdentity.ErrorMessage
                                 If Err <> "" Then
-                                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
+                                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
                                     Exit Sub
                                 Else
                                     QaidID.Text = qaidIdentity.Identity
@@ -660,7 +660,7 @@ Partial Public Class FrmSickFatora
                                 Dim qaidIdentity As VelratoIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblQaidNo", "QaidID", OBJ.ToDec(User, vbNullString), txtq_)
                                 Err = qaidIdentity.ErrorMessage
                                 If Err <> "" Then
-                                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
+                                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
                                     Exit Sub
                                 Else
                                     QaidID.Text = qaidIdentity.Identity

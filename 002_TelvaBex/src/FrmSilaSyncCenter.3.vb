@@ -215,7 +215,7 @@ Partial Public Class FrmSilaSyncCenter
                     form.Show(Me)
             End Select
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                 ex, "FrmSilaSyncCenter.OpenDocumentButton_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try

@@ -115,7 +115,7 @@ Partial Public Class FrmSilaSyncCenter
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage("تعذر التنفيذ: " & ex.Message,
                 "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex,
                 "FrmSilaSyncCenter.RunAction", Me,
                 ex.Message, MessageBoxIcon.Exclamation, "")

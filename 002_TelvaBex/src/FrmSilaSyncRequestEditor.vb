@@ -220,7 +220,7 @@ Public Class FrmSilaSyncRequestEditor
             ' Unexpected failures also open the error details window. Access and state errors only
             ' update the status line.
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage("تعذر الإرسال: " & ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, NameOf(FrmSilaSyncRequestEditor) & ".SendButton_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, NameOf(FrmSilaSyncRequestEditor) & ".SendButton_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 

@@ -599,7 +599,7 @@ Partial Public Class FrmSlabEditor
             End If
             ' Any load failure reports and closes the form rather than leaving a half-filled
             ' editor.
-            FrmSilaErrorDetails.ShowFailure("تعذر فتح ألواح الصنف.", ex, "FrmSlabEditor.Shown", Me, ex.Message, "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر فتح ألواح الصنف.", ex, "FrmSlabEditor.Shown", Me, ex.Message, "")
             Close()
         Finally
             ' SetBusy must not run on a disposed form, but must run in every other path so the

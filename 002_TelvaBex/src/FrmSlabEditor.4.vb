@@ -112,7 +112,7 @@ Partial Public Class FrmSlabEditor
             StatusLabel.Text = statusText
         Catch ex As Exception
             If IsDisposed Then Exit Sub
-            FrmSilaErrorDetails.ShowFailure("تعذر إضافة الألواح.", ex, "FrmSlabEditor.AddDimensions", Me, ex.Message, "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر إضافة الألواح.", ex, "FrmSlabEditor.AddDimensions", Me, ex.Message, "")
         Finally
             ' Busy state and focus are restored on success, error or early exit, but never on a
             ' disposed form.
@@ -165,13 +165,13 @@ Partial Public Class FrmSlabEditor
                     StatusLabel.Text = statusText
                 Case SilaSlabSaveOutcome.Failed
                     StatusLabel.Text = JoinMessages(result.Message, String.Empty, "تعذر حفظ الباركود.")
-                    FrmSilaErrorDetails.ShowFailure(StatusLabel.Text, New InvalidOperationException(JoinMessages(result.ErrorText, String.Empty, StatusLabel.Text)), "FrmSlabEditor.Save", Me, result.ErrorText, "")
+                    FrmVelratoErrorDetails.ShowFailure(StatusLabel.Text, New InvalidOperationException(JoinMessages(result.ErrorText, String.Empty, StatusLabel.Text)), "FrmSlabEditor.Save", Me, result.ErrorText, "")
                 Case Else
                     ShowWarning(JoinMessages(result.Message, result.ErrorText, "تعذر حفظ الباركود."))
             End Select
         Catch ex As Exception
             If IsDisposed Then Exit Sub
-            FrmSilaErrorDetails.ShowFailure("تعذر حفظ الباركود.", ex, "FrmSlabEditor.Save", Me, ex.Message, "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر حفظ الباركود.", ex, "FrmSlabEditor.Save", Me, ex.Message, "")
         Finally
             If Not IsDisposed Then SetBusy(False)
         End Try

@@ -63,7 +63,7 @@ Partial Public Class FrmSlabEditor
             StatusLabel.Text = message
         Catch ex As Exception
             If IsDisposed Then Return
-            FrmSilaErrorDetails.ShowFailure("تعذر حفظ الحزمة الفرعية.", ex, "FrmSlabEditor.SubPack", Me, ex.Message, "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر حفظ الحزمة الفرعية.", ex, "FrmSlabEditor.SubPack", Me, ex.Message, "")
         Finally
             If Not IsDisposed Then SetBusy(False)
         End Try
@@ -102,7 +102,7 @@ Partial Public Class FrmSlabEditor
                 If pack.Length > 0 AndAlso res.DeletedIds.Count = 0 AndAlso res.SkippedSoldIds.Count = 0 AndAlso res.SkippedReferencedIds.Count = 0 AndAlso res.ErrorText = "اختر الحزمة أولًا." Then
                     ShowInformation(res.ErrorText)
                 Else
-                    FrmSilaErrorDetails.ShowFailure("تعذر حذف الألواح.", New InvalidOperationException(res.ErrorText), "FrmSlabEditor.Delete", Me, res.ErrorText, "")
+                    FrmVelratoErrorDetails.ShowFailure("تعذر حذف الألواح.", New InvalidOperationException(res.ErrorText), "FrmSlabEditor.Delete", Me, res.ErrorText, "")
                 End If
                 Return
             End If
@@ -122,7 +122,7 @@ Partial Public Class FrmSlabEditor
             End If
         Catch ex As Exception
             If IsDisposed Then Return
-            FrmSilaErrorDetails.ShowFailure("تعذر حذف الألواح.", ex, "FrmSlabEditor.Delete", Me, ex.Message, "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر حذف الألواح.", ex, "FrmSlabEditor.Delete", Me, ex.Message, "")
         Finally
             If Not IsDisposed Then SetBusy(False)
         End Try
@@ -135,7 +135,7 @@ Partial Public Class FrmSlabEditor
             Await RefreshAsync(True)
         Catch ex As Exception
             If IsDisposed Then Return
-            FrmSilaErrorDetails.ShowFailure("تعذر تحميل ألواح الصنف.", ex, "FrmSlabEditor.ShowSold", Me, ex.Message, "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر تحميل ألواح الصنف.", ex, "FrmSlabEditor.ShowSold", Me, ex.Message, "")
         Finally
             If Not IsDisposed Then SetBusy(False)
         End Try
@@ -161,7 +161,7 @@ Partial Public Class FrmSlabEditor
             End Using
         Catch ex As Exception
             If IsDisposed Then Return
-            FrmSilaErrorDetails.ShowFailure("تعذر إعداد كشف الصنف.", ex, "FrmSlabEditor.ItemStatement", Me, ex.Message, "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر إعداد كشف الصنف.", ex, "FrmSlabEditor.ItemStatement", Me, ex.Message, "")
         Finally
             ' The report is disposed only after the viewer's dialog has closed, or after a
             ' failure.

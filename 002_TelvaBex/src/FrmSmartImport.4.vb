@@ -14,13 +14,13 @@ Partial Public Class FrmSmartImport
         Try
             _sheets = SilaImportFileReader.ReadWorkbook(filePath)
         Catch ioEx As IOException
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر فتح الملف؛ إن كان مفتوحاً ببرنامج آخر أغلقه ثم حاول مرة أخرى.", ioEx, "FrmSmartImport.OpenFile", Me,
                 "تعذر فتح الملف؛ إن كان مفتوحاً ببرنامج آخر أغلقه ثم حاول مرة أخرى." & vbCrLf & ioEx.Message,
                 MessageBoxIcon.Hand, "")
             Return
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر قراءة الملف.", ex, "FrmSmartImport.OpenFile", Me,
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر قراءة الملف.", ex, "FrmSmartImport.OpenFile", Me,
                 "تعذر قراءة الملف" & vbCrLf & ex.Message, MessageBoxIcon.Hand, "")
             Return
         End Try
@@ -422,7 +422,7 @@ Partial Public Class FrmSmartImport
                 ' An error is reported only when the last attempt throws. Earlier failures fall
                 ' through to the sleep and retry.
                 If attempt = 6 Then
-                    FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر قراءة الحافظة.", ex, "FrmSmartImport.ReadClipboardCells", Me,
+                    FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر قراءة الحافظة.", ex, "FrmSmartImport.ReadClipboardCells", Me,
                         "تعذر قراءة الحافظة" & vbCrLf & ex.Message, MessageBoxIcon.Hand, "")
                     Return Nothing
                 End If

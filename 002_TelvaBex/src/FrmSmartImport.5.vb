@@ -251,7 +251,7 @@ Partial Public Class FrmSmartImport
                 Process.Start(path)
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("خطأ في إنشاء الملف.", ex, "FrmSmartImport.BtnTemplate_Click", Me,
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("خطأ في إنشاء الملف.", ex, "FrmSmartImport.BtnTemplate_Click", Me,
                                                         "خطأ في إنشاء الملف" & ControlChars.NewLine & ex.Message,
                                                         MessageBoxIcon.Error, "")
         End Try

@@ -51,7 +51,7 @@ Partial Public Class FrmSmartImport
             If _emptyFields.Count > 0 Then RecomputeEmptyColumns()
             Return True
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر التحقق من البيانات.", ex, "FrmSmartImport.ValidateAllAsync", Me, "تعذر التحقق من البيانات" & vbCrLf & ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر التحقق من البيانات.", ex, "FrmSmartImport.ValidateAllAsync", Me, "تعذر التحقق من البيانات" & vbCrLf & ex.Message, MessageBoxIcon.Error, "")
             Return False
         Finally
             SetBusy(False, "")

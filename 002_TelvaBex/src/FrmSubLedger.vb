@@ -105,7 +105,7 @@ Public Class FrmSubLedger
                 BtnShow.PerformClick()
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmSubLedger.FormShown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmSubLedger.FormShown", Me, ex.Message, MessageBoxIcon.Exclamation, "")
             ' Any failure while opening closes the form instead of leaving it half set up.
             Close()
         End Try

@@ -240,7 +240,7 @@ Partial Public Class FrmSystemAlertsCenter
         Catch ex As Exception
             ' Every failure here, including a stale-reminder conflict, ends in this dialog rather
             ' than propagating.
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmSystemAlertsCenter.OpenFocusedAlert", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmSystemAlertsCenter.OpenFocusedAlert", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 

@@ -80,7 +80,7 @@ Partial Public Class FrmSystemAlertsCenter
         Catch cancel As OperationCanceledException
             ' Cancellation is expected when a newer refresh starts.
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "خطأ أثناء تحميل مركز التنبيهات.",
                 ex,
                 "FrmSystemAlertsCenter.RefreshAlertsAsync",

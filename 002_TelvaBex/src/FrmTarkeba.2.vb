@@ -82,7 +82,7 @@ Partial Public Class FrmTarkeba
                 End Try
             End Using
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmTarkeba.EditTemplateExpenseLines", Me, ex.Message, MessageBoxIcon.Error, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmTarkeba.EditTemplateExpenseLines", Me, ex.Message, MessageBoxIcon.Error, "")
         End Try
     End Sub
 
@@ -294,7 +294,7 @@ Partial Public Class FrmTarkeba
             If ERR.Trim <> "" Then
                 ' The outcome of the save is unknown at this point, so the user is told to reload
                 ' the record before retrying.
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في حفظ القالب " & vbCrLf & ERR, "FrmTarkeba.BtnSave_Click", Me, MessageBoxIcon.Warning)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في حفظ القالب " & vbCrLf & ERR, "FrmTarkeba.BtnSave_Click", Me, MessageBoxIcon.Warning)
                 Exit Sub
             Else
                 SaveStatus.ReportSaved(operationId, "تم الحفظ")
@@ -322,7 +322,7 @@ Partial Public Class FrmTarkeba
                 ERR = OBJ.SqlCommand("DELETE FROM TblTarkeba WHERE MontajID=" & OBJ.ToDec(MontajID.Text), False)
 
                 If Not String.IsNullOrWhiteSpace(ERR) Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmTarkeba.BtnDelete_Click", Me, MessageBoxIcon.Error)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmTarkeba.BtnDelete_Click", Me, MessageBoxIcon.Error)
                     Exit Sub
                 End If
             End If

@@ -178,7 +178,7 @@ Partial Public Class FrmTarkeba
             FocusProductQuantityDeferred()
         Catch ex As Exception
             _lookupOpening = False
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
             ex, "FrmTarkeba.Btn_copy_template_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
 
@@ -240,7 +240,7 @@ Partial Public Class FrmTarkeba
             End Using
 
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
             ex, "FrmTarkeba.Btn_print_template_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
 
@@ -375,7 +375,7 @@ Partial Public Class FrmTarkeba
 
         Catch ex As Exception
             _lookupOpening = False
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
             ex, "FrmTarkeba.btn_Search_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
             FocusProductNameDeferred()
         End Try

@@ -349,7 +349,7 @@ Partial Public Class FrmTree
         Catch ex As Exception
             ' Any failure while preparing the new account is shown to the user rather than
             ' propagated.
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmTree.BarAddParentTree_ItemClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmTree.BarAddParentTree_ItemClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
     ''' <summary>
@@ -402,7 +402,7 @@ Partial Public Class FrmTree
             TreeName.Text = ""
             TreeType.Text = ""
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmTree.BarAddTree_ItemClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmTree.BarAddTree_ItemClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 End Class

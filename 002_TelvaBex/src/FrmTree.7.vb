@@ -202,7 +202,7 @@ Partial Public Class FrmTree
                     RecordStatus.ReportEdited()
                 End If
                 If ERR <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbCrLf & ERR.Trim(), "FrmTree.BtnSave_Click", Me, MessageBoxIcon.Error)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbCrLf & ERR.Trim(), "FrmTree.BtnSave_Click", Me, MessageBoxIcon.Error)
                     Exit Sub
                 End If
                 TreeID.Text = insertResult.Identity
@@ -220,7 +220,7 @@ Partial Public Class FrmTree
                 If repairError <> "" Then
                     saveHadError = True
                     RecordStatus.ReportEdited()
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يُثبَّت رقم الحساب" & vbCrLf & repairError.Trim(), "FrmTree.BtnSave_Click", Me, MessageBoxIcon.Error)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يُثبَّت رقم الحساب" & vbCrLf & repairError.Trim(), "FrmTree.BtnSave_Click", Me, MessageBoxIcon.Error)
                     Exit Sub
                 End If
                 If numberingResult IsNot Nothing Then
@@ -239,7 +239,7 @@ Partial Public Class FrmTree
                 RecordStatus.ReportEdited()
             End If
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ بيانات المرتبات" & vbCrLf & ERR.Trim(), "FrmTree.BtnSave_Click", Me, MessageBoxIcon.Error)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ بيانات المرتبات" & vbCrLf & ERR.Trim(), "FrmTree.BtnSave_Click", Me, MessageBoxIcon.Error)
                 Exit Sub
             End If
             ' Moving postings sets saveChangedData, which suppresses the final "saved" status. A
@@ -252,7 +252,7 @@ Partial Public Class FrmTree
                     RecordStatus.ReportEdited()
                 End If
                 If ERR.Trim <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في نقل حركة الحساب" & vbCrLf & ERR.Trim(), "FrmTree.BtnSave_Click", Me, MessageBoxIcon.Error)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في نقل حركة الحساب" & vbCrLf & ERR.Trim(), "FrmTree.BtnSave_Click", Me, MessageBoxIcon.Error)
                 Else
                     XtraMessageBox.Show("تم نقل حركة الحساب بنجاح", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     ' Refresh Added Tree
@@ -298,7 +298,7 @@ Partial Public Class FrmTree
                 RecordStatus.ReportEdited()
             End If
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & vbCrLf & ERR.Trim(), "FrmTree.BtnSave_Click", Me, MessageBoxIcon.Error)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & vbCrLf & ERR.Trim(), "FrmTree.BtnSave_Click", Me, MessageBoxIcon.Error)
                 Exit Sub
             End If
             If RecordStatus.ReportSaved(updateOperation, "تم تعديل بيانات الحساب الأساسية") Then saveOperation = RecordStatus.BeginOperation()
@@ -308,7 +308,7 @@ Partial Public Class FrmTree
                 RecordStatus.ReportEdited()
             End If
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ بيانات المرتبات" & vbCrLf & ERR.Trim(), "FrmTree.BtnSave_Click", Me, MessageBoxIcon.Error)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ بيانات المرتبات" & vbCrLf & ERR.Trim(), "FrmTree.BtnSave_Click", Me, MessageBoxIcon.Error)
                 Exit Sub
             End If
             ' Edit stamps are written separately with the fixed yyyy-MM-dd format, not
@@ -324,7 +324,7 @@ Partial Public Class FrmTree
                 RecordStatus.ReportEdited()
             End If
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & vbCrLf & ERR.Trim(), "FrmTree.BtnSave_Click", Me, MessageBoxIcon.Error)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & vbCrLf & ERR.Trim(), "FrmTree.BtnSave_Click", Me, MessageBoxIcon.Error)
                 Exit Sub
             End If
             ' The hide flag is copied to every row whose ViewTree column at the next level holds
@@ -340,7 +340,7 @@ Partial Public Class FrmTree
                 RecordStatus.ReportEdited()
             End If
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & vbCrLf & ERR.Trim(), "FrmTree.BtnSave_Click", Me, MessageBoxIcon.Error)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & vbCrLf & ERR.Trim(), "FrmTree.BtnSave_Click", Me, MessageBoxIcon.Error)
                 Exit Sub
             End If
 

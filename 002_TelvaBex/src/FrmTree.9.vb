@@ -94,7 +94,7 @@ Partial Public Class FrmTree
         FrmSearchTree1.ShowDialog()
         ' A TreeID of 0 means the search dialog was closed without choosing an account.
         If FrmSearchTree1.TreeID = 0 Then
-            FrmSilaErrorDetails.ShowOpaqueFailure(
+            FrmVelratoErrorDetails.ShowOpaqueFailure(
                 "تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
                 "خطأ في نقل حركة الحساب" & vbCrLf & ERR.Trim(),
                 "FrmTree.BtnMoveTreeHaraka_Click",
@@ -107,7 +107,7 @@ Partial Public Class FrmTree
                 ' string means the move succeeded.
                 ERR = MoveTreeHaraka(OBJ.ToDec(FrmSearchTree1.TreeID), OBJ.ToDec(TreeID.Text))
                 If ERR.Trim() <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure(
+                    FrmVelratoErrorDetails.ShowOpaqueFailure(
                         "تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
                         "خطأ في نقل حركة الحساب" & vbCrLf & ERR.Trim(),
                         "FrmTree.BtnMoveTreeHaraka_Click",

@@ -58,7 +58,7 @@ Partial Public Class FrmTreeHaraka
         ' Some invoices may already be changed when this shows, so the message asks for a reload
         ' before any retry.
         If ERR.Trim <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure(
+            FrmVelratoErrorDetails.ShowOpaqueFailure(
                 "تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
                 "خطأ في تعديل الـفواتير المحددة" & vbCrLf & ERR.Trim,
                 "FrmTreeHaraka.BtnSetFatoraType_Click",

@@ -54,7 +54,7 @@ Partial Public Class FrmTreeHaraka
             frmTaswya.Show(Me)
 
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmTreeHaraka.BarQaidTaswyaFromTreeHaraka_ItemClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmTreeHaraka.BarQaidTaswyaFromTreeHaraka_ItemClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 
@@ -140,7 +140,7 @@ Partial Public Class FrmTreeHaraka
                     ' string literal.
                     ERR = OBJ.SqlCommand("UPDATE TblQaid SET SetPoint=1, SetPointNote=N'" & BayanTaswya.Replace("'", "''") & "' WHERE IDNumber=" & IDNumber & "", False)
                     If Not ERR = "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmTreeHaraka.BarBarSetPoint_ItemClick", Me, MessageBoxIcon.Error)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmTreeHaraka.BarBarSetPoint_ItemClick", Me, MessageBoxIcon.Error)
                     Else
                         SetUserHistory(0, 0, "مطابقة حركة", BayanTaswya & " للحساب: [ " & TreeName.Text.Trim & " ]  عند الساعة: " & Now() & " ")
                     End If
@@ -150,7 +150,7 @@ Partial Public Class FrmTreeHaraka
                     End If
                     ERR = OBJ.SqlCommand("UPDATE TblQaid SET SetPoint=0, SetPointNote='' WHERE IDNumber=" & IDNumber & "", False)
                     If Not ERR = "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmTreeHaraka.BarBarSetPoint_ItemClick", Me, MessageBoxIcon.Error)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmTreeHaraka.BarBarSetPoint_ItemClick", Me, MessageBoxIcon.Error)
                     Else
                         ' SetPointNote was read before the update, so the log keeps the note that
                         ' was just cleared.
@@ -163,7 +163,7 @@ Partial Public Class FrmTreeHaraka
             End If
 
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmTreeHaraka.BarBarSetPoint_ItemClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmTreeHaraka.BarBarSetPoint_ItemClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
 
     End Sub
@@ -180,7 +180,7 @@ Partial Public Class FrmTreeHaraka
             SilaArchiveLauncher.Open(Me, CLng(OBJ.ToDec(999999999, Nothing)), CLng(SetPointDocumentID), "بيانات مطابقة حركة", "", False, "إضـافـة مـسـتند | " & Me.TreeName.Text)
 
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmTreeHaraka.BarSetPointArchive_ItemClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmTreeHaraka.BarSetPointArchive_ItemClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
 
     End Sub

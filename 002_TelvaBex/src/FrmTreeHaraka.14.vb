@@ -622,7 +622,7 @@ Partial Public Class FrmTreeHaraka
                 DevExpress.XtraSplashScreen.SplashScreenManager.CloseDefaultWaitForm()
             Catch
             End Try
-            FrmSilaErrorDetails.ShowFailureWithSeverity("خطـأ في جلب حـركـة الحساب.",
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("خطـأ في جلب حـركـة الحساب.",
         ex, NameOf(FrmTreeHaraka) & "." & NameOf(PerformSearchAsync), Me,
                         "خطـأ في جلب حـركـة الحساب" & vbCrLf & ex.Message, MessageBoxIcon.Error, "")
         Finally

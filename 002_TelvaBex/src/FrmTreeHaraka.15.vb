@@ -39,7 +39,7 @@ Partial Public Class FrmTreeHaraka
                 SplashScreenManager.CloseDefaultWaitForm()
             Catch
             End Try
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmTreeHaraka.BtnPrint2_Click", Me, ex.Message, MessageBoxIcon.Hand, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmTreeHaraka.BtnPrint2_Click", Me, ex.Message, MessageBoxIcon.Hand, "")
         End Try
 
     End Sub

@@ -71,7 +71,7 @@ Partial Public Class FrmTreeHaraka
             FrmReport.ShowDialog()
 
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("خطـأ في طباعة كشف المطالبة.", ex, "FrmTreeHaraka.BtnPrintMotalaba_Click", Me, "خطـأ في طباعة كشف المطالبة" & vbNewLine & ex.Message, MessageBoxIcon.Hand, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("خطـأ في طباعة كشف المطالبة.", ex, "FrmTreeHaraka.BtnPrintMotalaba_Click", Me, "خطـأ في طباعة كشف المطالبة" & vbNewLine & ex.Message, MessageBoxIcon.Hand, "")
         Finally
             Try
 

@@ -345,7 +345,7 @@ Public Class FrmUser
                 SaveStatus.ReportSaveUnknown(operation)
                 NativeWritesBlocked = True
                 SyncDeleteButton()
-                FrmSilaErrorDetails.ShowResultFailure("تعذر تأكيد الحفظ. أعد فتح السجل قبل إعادة المحاولة.", userWrite.ErrorMessage, "FrmUser.SaveUserCard", Me, MessageBoxIcon.Exclamation)
+                FrmVelratoErrorDetails.ShowResultFailure("تعذر تأكيد الحفظ. أعد فتح السجل قبل إعادة المحاولة.", userWrite.ErrorMessage, "FrmUser.SaveUserCard", Me, MessageBoxIcon.Exclamation)
                 Exit Sub
             ElseIf Not userWrite.Committed Then
                 Dim staleUser As Boolean = False
@@ -376,7 +376,7 @@ Public Class FrmUser
                     End If
                 End If
                 SetUserStatus(failureText)
-                FrmSilaErrorDetails.ShowFailureWithSeverity(failureText, New InvalidOperationException(userWrite.ErrorMessage), "FrmUser.SaveUserCard", Me, userWrite.DiagnosticCode, MessageBoxIcon.Exclamation, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity(failureText, New InvalidOperationException(userWrite.ErrorMessage), "FrmUser.SaveUserCard", Me, userWrite.DiagnosticCode, MessageBoxIcon.Exclamation, "")
                 Exit Sub
             Else
                 NativeWritesBlocked = True
@@ -392,7 +392,7 @@ Public Class FrmUser
                     NativeWritesBlocked = userWrite.NeedsRefresh
                     SyncDeleteButton()
                     If userWrite.NeedsRefresh Then
-                        FrmSilaErrorDetails.ShowResultFailure("تم الحفظ. أعد فتح السجل لتحديث العرض.", userWrite.ErrorMessage, "FrmUser.SaveUserCard", Me, MessageBoxIcon.Information)
+                        FrmVelratoErrorDetails.ShowResultFailure("تم الحفظ. أعد فتح السجل لتحديث العرض.", userWrite.ErrorMessage, "FrmUser.SaveUserCard", Me, MessageBoxIcon.Information)
                     End If
                 Catch
                     DevExpress.XtraEditors.XtraMessageBox.Show("التُزم حفظ المستخدم رقم " & userWrite.UserNo.ToString(System.Globalization.CultureInfo.InvariantCulture) & "، لكن تعذر تحديث البطاقة. أعد فتح هذا المستخدم ولا تكرر الحفظ.", "حفظ ملتزم", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -425,7 +425,7 @@ Public Class FrmUser
                     SyncDeleteButton()
                 End If
                 If Not ValidatedDelete.Committed Then
-                    FrmSilaErrorDetails.ShowResultFailure("تعذر تأكيد الحفظ. أعد فتح السجل قبل إعادة المحاولة.", ValidatedDelete.ErrorMessage, "FrmUser.BtnDelete_Click", Me, MessageBoxIcon.Exclamation)
+                    FrmVelratoErrorDetails.ShowResultFailure("تعذر تأكيد الحفظ. أعد فتح السجل قبل إعادة المحاولة.", ValidatedDelete.ErrorMessage, "FrmUser.BtnDelete_Click", Me, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If
                 ' After a committed delete the stamp is dropped, and New resets the card, which
@@ -1214,7 +1214,7 @@ Public Class FrmUser
             ' If the copy fails, the name is cleared so the field never names a file that was not
             ' copied.
             UserSingPath.Text = ""
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmUser.BtnSelectImage_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmUser.BtnSelectImage_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 

@@ -53,7 +53,7 @@ Public Class FrmUserBranches
                 SaveStatus.ReportSaveUnknown(SaveStatus.BeginOperation())
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                 ex,
                 "FrmUserBranches.UserBranchesShown",
@@ -130,7 +130,7 @@ Public Class FrmUserBranches
             _branchSaveUnknown = True
             SaveStatus.ReportSaveUnknown(saveStep)
             StatusLabel.Text = "تعذر تأكيد حفظ الفروع المسموحة. أغلق الشاشة وأعد فتح إعدادات المستخدم وتحقق قبل المحاولة."
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 StatusLabel.Text,
                 ex,
                 "FrmUserBranches.SaveClick",
@@ -140,7 +140,7 @@ Public Class FrmUserBranches
                 "")
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
                 ex,
                 "FrmUserBranches.SaveClick",

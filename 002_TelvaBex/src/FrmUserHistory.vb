@@ -246,7 +246,7 @@ Public Class FrmUserHistory
                 qaid.Show(Me)
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmUserHistory.GridView1_DoubleClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmUserHistory.GridView1_DoubleClick", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
     Private Function TryOpenFixedAssetHistoryTarget(harakaType As String, documentId As Long) As Boolean
@@ -355,7 +355,7 @@ Public Class FrmUserHistory
         ' delete will not match what is shown.
         ERR = OBJ.SqlCommand("DELETE FROM TblUserHitory WHERE 1=1 " & where, False)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في مسح حركة المستخدمين" & vbNewLine & ERR.Trim, "FrmUserHistory.BtnClearTable_Click", Me, MessageBoxIcon.Exclamation)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في مسح حركة المستخدمين" & vbNewLine & ERR.Trim, "FrmUserHistory.BtnClearTable_Click", Me, MessageBoxIcon.Exclamation)
         End If
         SetUserHistory(0, 0, "مسح حركة المستخدمين", "مسح حركة المستخدمين  عند الساعة: " & Now() & " ")
         BtnSearch_Click(Nothing, Nothing)
@@ -417,7 +417,7 @@ Public Class FrmUserHistory
             ' Cancellation is expected when a newer search starts and is ignored.
             Exit Sub
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("خطأ أثناء تحميل البيانات.", ex, "FrmUserHistory.BtnSearch_Click", Me, "خطأ أثناء تحميل البيانات: " & ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("خطأ أثناء تحميل البيانات.", ex, "FrmUserHistory.BtnSearch_Click", Me, "خطأ أثناء تحميل البيانات: " & ex.Message, MessageBoxIcon.Exclamation, "")
             Exit Sub
         End Try
 

@@ -111,7 +111,7 @@ Public Class FrmUserSecurityRoles
         ' confirm and save handlers exit early.
         If Not result.Loaded Then
             BtnSaveAssignments.Enabled = False
-            FrmSilaErrorDetails.ShowResultFailure(
+            FrmVelratoErrorDetails.ShowResultFailure(
                 "تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", result.ErrorMessage,
                 "FrmUserSecurityRoles.LoadAssignments", Me, MessageBoxIcon.Exclamation)
             Exit Sub
@@ -311,13 +311,13 @@ Public Class FrmUserSecurityRoles
             SaveStatus.ReportSaveUnknown(operation)
             SaveCommitted = True
             BtnSaveAssignments.Enabled = False
-            FrmSilaErrorDetails.ShowResultFailure(
+            FrmVelratoErrorDetails.ShowResultFailure(
                 "تعذر تأكيد الحفظ. أعد فتح السجل قبل إعادة المحاولة.", saveResult.ErrorMessage,
                 "FrmUserSecurityRoles.BtnSaveAssignments_Click", Me, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
         If Not saveResult.Committed Then
-            FrmSilaErrorDetails.ShowResultFailure(
+            FrmVelratoErrorDetails.ShowResultFailure(
                 "تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", saveResult.ErrorMessage,
                 "FrmUserSecurityRoles.BtnSaveAssignments_Click", Me, MessageBoxIcon.Exclamation)
             Exit Sub
@@ -326,7 +326,7 @@ Public Class FrmUserSecurityRoles
         SaveCommitted = True
         BtnSaveAssignments.Enabled = False
         If saveResult.NeedsRefresh Then
-            FrmSilaErrorDetails.ShowResultFailure("تم الحفظ. أعد فتح السجل لتحديث العرض.",
+            FrmVelratoErrorDetails.ShowResultFailure("تم الحفظ. أعد فتح السجل لتحديث العرض.",
                 saveResult.ErrorMessage,
                 "FrmUserSecurityRoles.SaveAssignments.Refresh", Me, MessageBoxIcon.Information)
         ElseIf secrecyNotice <> String.Empty Then

@@ -114,7 +114,7 @@ Public Class FrmWelvezoDriver
             SaveTime.Text = Format(Now, "HH:mm:ss")
             ERR = OBJ.AddNewRowByTableName("TblWelvezoDriver", Me, False, Nothing)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbNewLine & ERR, NameOf(FrmWelvezoDriver) & "." & NameOf(BtnSave_Click), Me, MessageBoxIcon.Error)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbNewLine & ERR, NameOf(FrmWelvezoDriver) & "." & NameOf(BtnSave_Click), Me, MessageBoxIcon.Error)
                 Exit Sub
             End If
             '****************************************************** 
@@ -149,7 +149,7 @@ Public Class FrmWelvezoDriver
                 '*************************************************************
                 ERR = OBJ.UpdateRowByTableName("TblWelvezoDriver", "WelvezoDriverID", WelvezoDriverID.Text, Me, False, False, Nothing)
                 If ERR <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & vbNewLine & ERR, NameOf(FrmWelvezoDriver) & "." & NameOf(BtnSave_Click), Me, MessageBoxIcon.Error)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & vbNewLine & ERR, NameOf(FrmWelvezoDriver) & "." & NameOf(BtnSave_Click), Me, MessageBoxIcon.Error)
                     Exit Sub
                 End If
                 ' A second update clears the soft-delete fields and stamps the edit audit. Saving
@@ -157,7 +157,7 @@ Public Class FrmWelvezoDriver
                 Dim sql = "UPDATE TblWelvezoDriver SET Del=0, EditUser=" & User & ", EditDate='" & Format(Now, "yyyy-MM-dd") & "', EditTime='" & Format(Now, "HH:mm:ss") & "', DeleteUser=NULL, DeleteDate=NULL, DeleteTime=NULL WHERE WelvezoDriverID=" & OBJ.ToDec(WelvezoDriverID.Text)
                 ERR = OBJ.SqlCommand(sql, False)
                 If ERR <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbNewLine & ERR, NameOf(FrmWelvezoDriver) & "." & NameOf(BtnSave_Click), Me, MessageBoxIcon.Error)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbNewLine & ERR, NameOf(FrmWelvezoDriver) & "." & NameOf(BtnSave_Click), Me, MessageBoxIcon.Error)
                     Exit Sub
                 End If
                 '*************************************************************
@@ -191,7 +191,7 @@ Public Class FrmWelvezoDriver
         Dim Sql = "UPDATE TblWelvezoDriver SET Del=1, DeleteUser=" & User & ", DeleteDate='" & Format(Now, "yyyy-MM-dd") & "', DeleteTime='" & Format(Now, "HH:mm:ss") & "' WHERE WelvezoDriverID=" & OBJ.ToDec(WelvezoDriverID.Text)
         ERR = OBJ.SqlCommand(Sql, False)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حذف السجل" & vbNewLine & ERR, NameOf(FrmWelvezoDriver) & "." & NameOf(BtnDelete_Click), Me, MessageBoxIcon.Error)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حذف السجل" & vbNewLine & ERR, NameOf(FrmWelvezoDriver) & "." & NameOf(BtnDelete_Click), Me, MessageBoxIcon.Error)
             Exit Sub
         End If
         SetUserHistory(0, 0, "حذف سائق", "حذف السائق [ " & OBJ.ToDec(WelvezoDriverID.Text) & " - " & WelvezoDriverName.Text.Trim & " ]  عند الساعة: " & Now & " ")
@@ -262,7 +262,7 @@ Public Class FrmWelvezoDriver
             '-------------------------------------------------------------------------------------------
             ERR = OBJ.GetDataRowByQuery(Sql, Me)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
                                                       ERR, NameOf(FrmWelvezoDriver) & "." & NameOf(WelvezoDriverID_KeyDown), Me, MessageBoxIcon.Error)
             End If
         End Using

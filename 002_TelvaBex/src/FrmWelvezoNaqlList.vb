@@ -81,7 +81,7 @@ Public Class FrmWelvezoNaqlList
             SaveTime.Text = Format(Now, "HH:mm:ss")
             ERR = OBJ.AddNewRowByTableName("TblWelvezoNaqlList", Me, False, Nothing)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbCrLf & ERR, "FrmWelvezoNaqlList.BtnSave_Click", Me, MessageBoxIcon.Hand)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbCrLf & ERR, "FrmWelvezoNaqlList.BtnSave_Click", Me, MessageBoxIcon.Hand)
                 Exit Sub
             End If
             ' The new list's ID is taken as the highest WelvezoNaqlListID saved by the current
@@ -95,7 +95,7 @@ Public Class FrmWelvezoNaqlList
             If IsNothing(e) OrElse XtraMessageBox.Show("هـل تريد تأكيد تعديل الـبيانات ؟", "رسـالة", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) <> vbNo Then
                 ERR = OBJ.UpdateRowByTableName("TblWelvezoNaqlList", "WelvezoNaqlListID", WelvezoNaqlListID.Text, Me, False, False, Nothing)
                 If ERR <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & vbCrLf & ERR, "FrmWelvezoNaqlList.BtnSave_Click", Me, MessageBoxIcon.Hand)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & vbCrLf & ERR, "FrmWelvezoNaqlList.BtnSave_Click", Me, MessageBoxIcon.Hand)
                     Exit Sub
                 End If
                 ' This second update sets Del=0 and clears the delete stamps, so saving a
@@ -103,7 +103,7 @@ Public Class FrmWelvezoNaqlList
                 Dim SQLString As Object = "UPDATE TblWelvezoNaqlList SET Del=0, EditUser=" & User & ", EditDate='" & Format(Now, "yyyy-MM-dd") & "', EditTime='" & Format(Now, "HH:mm:ss") & "', DeleteUser=NULL, DeleteDate=NULL, DeleteTime=NULL WHERE WelvezoNaqlListID=" & OBJ.ToDec(WelvezoNaqlListID.Text, Nothing)
                 ERR = OBJ.SqlCommand(SQLString, False)
                 If ERR <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbCrLf & ERR, "FrmWelvezoNaqlList.BtnSave_Click", Me, MessageBoxIcon.Hand)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbCrLf & ERR, "FrmWelvezoNaqlList.BtnSave_Click", Me, MessageBoxIcon.Hand)
                     Exit Sub
                 End If
                 FillGrid()
@@ -122,7 +122,7 @@ Public Class FrmWelvezoNaqlList
             Dim SQLString As Object = "UPDATE TblWelvezoNaqlList SET Del=1, DeleteUser=" & User & ", DeleteDate='" & Format(Now, "yyyy-MM-dd") & "', DeleteTime='" & Format(Now, "HH:mm:ss") & "' WHERE WelvezoNaqlListID=" & OBJ.ToDec(WelvezoNaqlListID.Text, Nothing)
             ERR = OBJ.SqlCommand(SQLString, False)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حذف السجل" & vbCrLf & ERR, "FrmWelvezoNaqlList.BtnDelete_Click", Me, MessageBoxIcon.Hand)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حذف السجل" & vbCrLf & ERR, "FrmWelvezoNaqlList.BtnDelete_Click", Me, MessageBoxIcon.Hand)
                 Exit Sub
             End If
 
@@ -199,7 +199,7 @@ Public Class FrmWelvezoNaqlList
         ' call writes a "view" history entry.
         ERR = OBJ.GetDataRowByQuery("SELECT * FROM TblWelvezoNaqlList  WHERE WelvezoNaqlListID=" & OBJ.ToDec(WelvezoNaqlListID.Text, Nothing), Me)
         If ERR <> "" Then
-            FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmWelvezoNaqlList.WelvezoNaqlListID_KeyDown", Me, MessageBoxIcon.Hand)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmWelvezoNaqlList.WelvezoNaqlListID_KeyDown", Me, MessageBoxIcon.Hand)
         End If
         SetUserHistory(0, 0, "عرض بيانات قائمة نقل", "عرض بيانات قائمة النقل: [ " & OBJ.ToDec(WelvezoNaqlListID.Text, Nothing) & " - " & WelvezoNaqlListName.Text.Trim & " ]  عند الساعة: " & Now & " ")
     End Sub
@@ -238,7 +238,7 @@ Public Class FrmWelvezoNaqlList
                     ' On a failed write the error is shown, but the method still goes on to clear
                     ' the inputs and write the history entry.
                     If ERR.Trim <> "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل بشكل صحيح" & vbCrLf & ERR, "FrmWelvezoNaqlList.BtnAddWelvezoNaqlCity_Click", Me, MessageBoxIcon.Hand)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل بشكل صحيح" & vbCrLf & ERR, "FrmWelvezoNaqlList.BtnAddWelvezoNaqlCity_Click", Me, MessageBoxIcon.Hand)
                     End If
                     ' The log text is built before the city section is cleared, because clearing
                     ' empties the city name it quotes.
@@ -252,7 +252,7 @@ Public Class FrmWelvezoNaqlList
                 Else
                     ERR = OBJ.UpdateRowByQuery("SELECT * FROM TblWelvezoNaqlListPrice WHERE IDNumber=" & OBJ.ToDec(IDNumber.Text, Nothing), GroupControl1)
                     If ERR.Trim <> "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل بشكل صحيح" & vbCrLf & ERR, "FrmWelvezoNaqlList.BtnAddWelvezoNaqlCity_Click", Me, MessageBoxIcon.Hand)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل بشكل صحيح" & vbCrLf & ERR, "FrmWelvezoNaqlList.BtnAddWelvezoNaqlCity_Click", Me, MessageBoxIcon.Hand)
                     End If
                     Dim ss2 As String = "تعديل المدينة [ " & WelvezoNaqlCityName.Text.Trim & " ]  في قائمة [ " & WelvezoNaqlListName.Text & " ]  عند الساعة:  " & Now & "  "
                     Dim Ac As String = "تعديل مدينة في قائمة نقل" : Dim acc As String = ss2
@@ -261,7 +261,7 @@ Public Class FrmWelvezoNaqlList
                 End If
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmWelvezoNaqlList.BtnAddWelvezoNaqlCity_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmWelvezoNaqlList.BtnAddWelvezoNaqlCity_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 
@@ -282,14 +282,14 @@ Public Class FrmWelvezoNaqlList
             ' a hard delete, unlike the soft delete used for whole lists.
             ERR = OBJ.SqlCommand("DELETE FROM TblWelvezoNaqlListPrice WHERE IDNumber=" & OBJ.ToDec(GridView1.GetFocusedRowCellDisplayText(colIDNumber), Nothing) & "", False)
             If ERR.Trim <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حذف السجل بشكل صحيح" & vbCrLf & ERR, "FrmWelvezoNaqlList.BtnRemoveWelvezoNaqlCity_Click", Me, MessageBoxIcon.Hand)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حذف السجل بشكل صحيح" & vbCrLf & ERR, "FrmWelvezoNaqlList.BtnRemoveWelvezoNaqlCity_Click", Me, MessageBoxIcon.Hand)
             End If
             Dim ss2 As String = "حذف المدينة [ " & TNumber & " ]  من قائمة [ " & WelvezoNaqlListName.Text & " ]  عند الساعة:  " & Now & "  "
             Dim Ac As String = "حذف مدينة لقائمة نقل" : Dim acc As String = ss2
             SetUserHistory(0, 0, Ac, acc)
             BtnClearWelvezoList_Click(Nothing, Nothing)
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmWelvezoNaqlList.BtnRemoveWelvezoNaqlCity_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmWelvezoNaqlList.BtnRemoveWelvezoNaqlCity_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 
@@ -320,7 +320,7 @@ Public Class FrmWelvezoNaqlList
 
             ERR = OBJ.GetDataRowByQuery("SELECT * FROM TblWelvezoNaqlList a WHERE WelvezoNaqlListID=" & OBJ.ToDec(WelvezoNaqlListID.Text, Nothing), Me)
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmWelvezoNaqlList.WelvezoNaqlListName_ButtonClick", Me, MessageBoxIcon.Hand)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmWelvezoNaqlList.WelvezoNaqlListName_ButtonClick", Me, MessageBoxIcon.Hand)
             End If
             FillGrid()
         End If
@@ -417,7 +417,7 @@ Public Class FrmWelvezoNaqlList
                     Dim SS As Object = "SELECT *, (SELECT WelvezoNaqlCityName FROM TblWelvezoNaqlCity WHERE WelvezoNaqlCityID=a.WelvezoNaqlCityID) AS WelvezoNaqlCityName FROM TblWelvezoNaqlListPrice a WHERE IDNumber=" & TextID
                     ERR = OBJ.GetDataRowByQuery(SS, GroupControl2)
                     If ERR <> "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmWelvezoNaqlList.GridView2_DoubleClick", Me, MessageBoxIcon.Hand)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmWelvezoNaqlList.GridView2_DoubleClick", Me, MessageBoxIcon.Hand)
                     End If
                 End If
             End If

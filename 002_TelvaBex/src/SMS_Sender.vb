@@ -201,7 +201,7 @@ Module SMS_Sender
             ' because the messages have already gone out.
             Process.Start(FilePath)
         Catch Ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تم الإرسال. تعذر فتح سجل الإرسال.", Ex, "SMS_Sender.SaveAndOpenSmsLog", Nothing,
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تم الإرسال. تعذر فتح سجل الإرسال.", Ex, "SMS_Sender.SaveAndOpenSmsLog", Nothing,
                 "تم الإرسال، لكن تعذر فتح ملف السجل" & vbCrLf & Ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
@@ -324,7 +324,7 @@ Module SMS_Sender
             XtraMessageBox.Show(msg, "إرسال الرسائل", MessageBoxButtons.OK, MessageBoxIcon.Information)
             SetUserHistory(0, 0, "إرسال رسالة نصية SMS", msg)
         Catch Ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity(
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.",
                 Ex,
                 "SMS_Sender.SendMelsavelSMSRowsWithUiAsync",

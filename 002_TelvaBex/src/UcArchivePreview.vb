@@ -270,7 +270,7 @@ Public Class UcArchivePreview
         End Try
     End Sub
     Private Sub ShowError(ex As Exception)
-        FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "UcArchivePreview.ShowError", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+        FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "UcArchivePreview.ShowError", Me, ex.Message, MessageBoxIcon.Exclamation, "")
     End Sub
 
     ''' <summary>
