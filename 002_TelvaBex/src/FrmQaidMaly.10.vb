@@ -139,7 +139,7 @@ Partial Public Class FrmQaidMaly
                 ' publication is reported as KNOWN_COMMIT_RELOAD, not as a failed save, and the
                 ' flag stays set on the form.
                 _qaidKnownSaveNeedsReload = True
-                SilaQaidWorkflowDiagnostics.Write(
+                VelratoQaidWorkflowDiagnostics.Write(
                     "LEGACY_INSERT_PUBLICATION",
                     OBJ.ToDec(QaidID.Text, Nothing),
                     "KNOWN_COMMIT_RELOAD")
@@ -361,7 +361,7 @@ Partial Public Class FrmQaidMaly
             deleteFeedback = "LINE_DELETE_SERVICE_FAILED"
         End Try
         If Not deleteAccepted Then
-            SilaQaidWorkflowDiagnostics.Write("LINE_DELETE_FAILED", OBJ.ToDec(QaidID.Text, Nothing), deleteFeedback)
+            VelratoQaidWorkflowDiagnostics.Write("LINE_DELETE_FAILED", OBJ.ToDec(QaidID.Text, Nothing), deleteFeedback)
             ' An unknown outcome asks for a reload, because the line may already be gone. Every
             ' other failure points at edit rights and voucher state.
             XtraMessageBox.Show(If(

@@ -15,7 +15,7 @@ Partial Public Class FrmQaidMaly
         ' The condition is checked each time it is needed, not once now. The pending mark shows
         ' only for a saved voucher (QaidID > 0) that has DocumentWait = 1 and Del <> 1.
         SilaPendingDocumentWatermark.Attach(GridControl1, Function() OBJ.ToDec(QaidID.Text, Nothing) > 0 AndAlso OBJ.ToDec(DocumentWait.Text, Nothing) = 1 AndAlso OBJ.ToDec(Del.Text, Nothing) <> 1, DocumentWait, QaidID, Del)
-        SilaDocumentStateMark.Attach(Me, GridControl1, LblTitel, DeletedDocumentLable, DonDocumentLable, TarhelQaidLable)
+        VelratoDocumentStateMark.Attach(Me, GridControl1, LblTitel, DeletedDocumentLable, DonDocumentLable, TarhelQaidLable)
         colTreeParentName.Caption = SilaSubLedgerDisplay.ParentCaption()
         SilaQaidLineSqlWriter.TreeParentNameSql = Function(legacy As String) SilaSubLedgerDisplay.ParentNameSql("a.TreeID", legacy)
         SilaQaidLineSqlWriter.PartyNameSql = Function() VelratoPartyLinkService.PartyNameSql("a.TreeID")

@@ -65,8 +65,8 @@ Partial Public Class FrmQaidMaly
         If Not snapshot.IsReadable OrElse Not snapshot.BelongsTo(OBJ.SQLconn.ConnectionString) Then Throw New InvalidOperationException("QaidNumberFooterSourceChanged")
         ' Falls back to the on-screen SumMa and SumDa text when the hook supplies no formatted
         ' text.
-        debitText = SilaNumberDisplayHooks.TextOrLegacy(snapshot, VelratoNumberKind.Amount, _qaidPrintRawDebit.Value, SumMa.Text)
-        creditText = SilaNumberDisplayHooks.TextOrLegacy(snapshot, VelratoNumberKind.Amount, _qaidPrintRawCredit.Value, SumDa.Text)
+        debitText = VelratoNumberDisplayHooks.TextOrLegacy(snapshot, VelratoNumberKind.Amount, _qaidPrintRawDebit.Value, SumMa.Text)
+        creditText = VelratoNumberDisplayHooks.TextOrLegacy(snapshot, VelratoNumberKind.Amount, _qaidPrintRawCredit.Value, SumDa.Text)
     End Sub
     Private Function PrepareShiftForSave() As Boolean
         If Not SilaShiftService.PrepareFinancialShift(Me, ShiftID) Then Return False

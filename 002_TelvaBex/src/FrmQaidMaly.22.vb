@@ -128,7 +128,7 @@ Partial Public Class FrmQaidMaly
         Catch
             ' QaidID.Text is set before the load, so a failed load logs the ID being opened rather
             ' than the one shown before. The exception is logged and not rethrown.
-            SilaQaidWorkflowDiagnostics.Write("NAV_PREV_FAILED", OBJ.ToDec(QaidID.Text), "NAVIGATION_EXCEPTION")
+            VelratoQaidWorkflowDiagnostics.Write("NAV_PREV_FAILED", OBJ.ToDec(QaidID.Text), "NAVIGATION_EXCEPTION")
         Finally
             BtnPrev.Enabled = True
         End Try
@@ -159,7 +159,7 @@ Partial Public Class FrmQaidMaly
             QaidID_KeyDown(Nothing, Nothing, False)
             BtnNext.Enabled = True
         Catch
-            SilaQaidWorkflowDiagnostics.Write("NAV_NEXT_FAILED", OBJ.ToDec(QaidID.Text), "NAVIGATION_EXCEPTION")
+            VelratoQaidWorkflowDiagnostics.Write("NAV_NEXT_FAILED", OBJ.ToDec(QaidID.Text), "NAVIGATION_EXCEPTION")
         Finally
             BtnNext.Enabled = True
         End Try

@@ -220,7 +220,7 @@ Partial Public Class FrmQaidMaly
                     Exit For
                 Catch
                     _qaidQuickInitFailed = True
-                    SilaQaidWorkflowDiagnostics.Write("QUICK_INIT_FAILED", 0L, "ATTEMPT_" & attempt.ToString())
+                    VelratoQaidWorkflowDiagnostics.Write("QUICK_INIT_FAILED", 0L, "ATTEMPT_" & attempt.ToString())
                 End Try
             Next
         End If

@@ -221,7 +221,7 @@ Partial Public Class FrmQaidMaly
             ' it was and the failure is shown.
             loaded = If(currentQaidID > 0, _qaidQuickWriter.LoadLines(currentQaidID), New List(Of VelratoQaidLineDraft))
         Catch ex As Exception
-            SilaQaidWorkflowDiagnostics.Write("LOAD_RETRY", currentQaidID, "FIRST_FAILED")
+            VelratoQaidWorkflowDiagnostics.Write("LOAD_RETRY", currentQaidID, "FIRST_FAILED")
             Try
                 loaded = _qaidQuickWriter.LoadLines(currentQaidID)
             Catch retryEx As Exception

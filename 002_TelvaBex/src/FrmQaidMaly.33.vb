@@ -238,7 +238,7 @@ Partial Public Class FrmQaidMaly
            result.QaidMalyID <= 0 OrElse result.QaidID <= 0 OrElse result.IDNumber <= 0 Then
             Dim code As String = If(result Is Nothing, "NO_RESULT", result.ErrorCode)
             QaidRecordNativeSaveFailure(code)
-            SilaQaidWorkflowDiagnostics.Write("FIRST_LINE_COMMIT_FAILED", 0, code)
+            VelratoQaidWorkflowDiagnostics.Write("FIRST_LINE_COMMIT_FAILED", 0, code)
             Dim failure = VelratoQaidLineSaveResult.Failure(
                 "", If(result Is Nothing, "", result.FocusField), code)
             errorText = SilaQaidSaveFeedback.MessageFor(failure)
@@ -292,7 +292,7 @@ Partial Public Class FrmQaidMaly
         Catch ex As Exception
             _qaidKnownSaveNeedsReload = True
             line.RequiresReconcile = True
-            SilaQaidWorkflowDiagnostics.Write("FIRST_LINE_KNOWN_COMMIT_UI_FAILED",
+            VelratoQaidWorkflowDiagnostics.Write("FIRST_LINE_KNOWN_COMMIT_UI_FAILED",
                                               result.QaidID, ex.GetType().Name)
             Return VelratoQaidLineSaveResult.Success(result.IDNumber, result.PersistedLine)
         Finally
@@ -362,7 +362,7 @@ Partial Public Class FrmQaidMaly
             _qaidKnownSaveNeedsReload = True
             QaidGridLastSaveSucceeded = False
             errorText = SilaQaidSaveFeedback.MessageFor(VelratoQaidLineSaveResult.Failure("", "", "KNOWN_COMMIT_RELOAD"))
-            SilaQaidWorkflowDiagnostics.Write("FIRST_LEGACY_PUBLICATION", CLng(OBJ.ToDec(QaidID.Text, Nothing)), ex.GetType().Name)
+            VelratoQaidWorkflowDiagnostics.Write("FIRST_LEGACY_PUBLICATION", CLng(OBJ.ToDec(QaidID.Text, Nothing)), ex.GetType().Name)
             Return False
         End Try
     End Function
@@ -451,7 +451,7 @@ Partial Public Class FrmQaidMaly
                 End Using
             End Using
         Catch ex As Exception
-            SilaQaidWorkflowDiagnostics.Write("REMINDER_TIME_SAVE_FAILED", qaidIdValue, ex.GetType().Name)
+            VelratoQaidWorkflowDiagnostics.Write("REMINDER_TIME_SAVE_FAILED", qaidIdValue, ex.GetType().Name)
         End Try
     End Sub
 
@@ -479,7 +479,7 @@ Partial Public Class FrmQaidMaly
             Call SetUserHistory(CLng(DocumentType_Sheet), CLng(OBJ.ToDec(QaidMalyID.Text, Nothing)),
                                 actionText, historyMessage)
         Catch ex As Exception
-            SilaQaidWorkflowDiagnostics.Write("HISTORY_FAILED", CLng(OBJ.ToDec(QaidID.Text, Nothing)), ex.GetType().Name)
+            VelratoQaidWorkflowDiagnostics.Write("HISTORY_FAILED", CLng(OBJ.ToDec(QaidID.Text, Nothing)), ex.GetType().Name)
         End Try
     End Sub
 

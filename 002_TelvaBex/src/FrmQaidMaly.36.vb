@@ -210,7 +210,7 @@ Partial Public Class FrmQaidMaly
             QaidApplyLoadedDocumentAccessState()
             FillGrid(-1, False)
         Catch ex As Exception
-            SilaQaidWorkflowDiagnostics.Write("REVALUATION_PUBLICATION", result.QaidID, ex.GetType().Name)
+            VelratoQaidWorkflowDiagnostics.Write("REVALUATION_PUBLICATION", result.QaidID, ex.GetType().Name)
             XtraMessageBox.Show("التسوية محفوظة برقم " & result.QaidMalyID.ToString & ". أعد فتحها من زر القيود الآلية دون إنشاء أخرى.", "رسالة")
         End Try
     End Sub

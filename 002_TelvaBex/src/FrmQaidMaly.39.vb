@@ -138,7 +138,7 @@ Partial Public Class FrmQaidMaly
         ' The load is retried only once; if the retry also fails, its exception replaces the first
         ' and is the one reported.
         If ex IsNot Nothing Then
-            SilaQaidWorkflowDiagnostics.Write("LOAD_RETRY", qaidNumber, "FIRST_FAILED")
+            VelratoQaidWorkflowDiagnostics.Write("LOAD_RETRY", qaidNumber, "FIRST_FAILED")
             Try
                 lines = Await Task.Run(Function() _qaidQuickWriter.LoadLines(qaidNumber))
                 ex = Nothing

@@ -100,7 +100,7 @@ Public Class FrmSearchQaid
             QaidMalyID = QaidMalyNo
             Me.Close()
         Catch
-            SilaQaidWorkflowDiagnostics.Write("SEARCH_SELECT_FAILED", 0, "GRID_SELECTION_EXCEPTION")
+            VelratoQaidWorkflowDiagnostics.Write("SEARCH_SELECT_FAILED", 0, "GRID_SELECTION_EXCEPTION")
         End Try
     End Sub
 
@@ -124,7 +124,7 @@ Public Class FrmSearchQaid
             QaidMalyID = QaidMalyNo
             Me.Close()
         Catch
-            SilaQaidWorkflowDiagnostics.Write("SEARCH_SELECT_FAILED", 0, "GRID_SELECTION_EXCEPTION")
+            VelratoQaidWorkflowDiagnostics.Write("SEARCH_SELECT_FAILED", 0, "GRID_SELECTION_EXCEPTION")
         End Try
     End Sub
 
@@ -319,7 +319,7 @@ Public Class FrmSearchQaid
             ' A failure that follows a cancellation is the query being cut short, so no message is
             ' shown.
             If ct.IsCancellationRequested OrElse VelratoQaidDocumentWorkflow.IsCancellationError(ex) Then Exit Sub
-            SilaQaidWorkflowDiagnostics.Write("SEARCH_FAILED", 0, "SEARCH_LOAD_EXCEPTION")
+            VelratoQaidWorkflowDiagnostics.Write("SEARCH_FAILED", 0, "SEARCH_LOAD_EXCEPTION")
             DevExpress.XtraEditors.XtraMessageBox.Show(
                 "تعذر تحميل قائمة القيود الآن. الرجاء إعادة المحاولة.",
                 "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Information)

@@ -74,7 +74,7 @@ Partial Public Class FrmSickFatora
             Rpt.Parameters("name2").Value = OBJ.GetValue("SELECT SubTitel AS name2 FROM TblInfo", "name2")
             Rpt.Parameters("address").Value = OBJ.GetValue("SELECT Adress AS address FROM TblInfo", "address")
             Rpt.PicLogo.ImageUrl = Application.StartupPath + "\rsc\" + OBJ.GetValue("SELECT ImagePath AS image_path FROM TblInfo", "image_path")
-            SilaDocumentStateMark.ApplyToReport(Rpt, Me)
+            VelratoDocumentStateMark.ApplyToReport(Rpt, Me)
 
             ' The document is built before either path so that printing and the preview both use
             ' the finished pages.

@@ -40,8 +40,8 @@ Partial Public Class FrmSickFatora
             Dim G_exm_no As String = GridView1.GetRowCellDisplayText(e.RowHandle, G_exam_no)
             Dim G_item_name As String = GridView1.GetRowCellDisplayText(e.RowHandle, colItemName)
 
-            Dim row_kmia As Object = OBJ.ToDec(SilaNumberDisplayHooks.LegacyCellText(GridView1, e.RowHandle, G_kmia))
-            Dim row_ItemSar As Object = OBJ.ToDec(SilaNumberDisplayHooks.LegacyCellText(GridView1, e.RowHandle, G_ItemSar))
+            Dim row_kmia As Object = OBJ.ToDec(VelratoNumberDisplayHooks.LegacyCellText(GridView1, e.RowHandle, G_kmia))
+            Dim row_ItemSar As Object = OBJ.ToDec(VelratoNumberDisplayHooks.LegacyCellText(GridView1, e.RowHandle, G_ItemSar))
 
             GridView1.SetRowCellValue(e.RowHandle, G_sum, row_kmia * row_ItemSar)
 
@@ -174,7 +174,7 @@ Partial Public Class FrmSickFatora
                     End If
 
                     ' Doctor share = line sum * percentage. For example, 200 * 35 / 100 = 70.
-                    r_total_price_doc = (OBJ.ToDec(SilaNumberDisplayHooks.LegacyCellText(GridView1, index, G_sum))) * (OBJ.ToDec(str_ameelnisba) / 100)
+                    r_total_price_doc = (OBJ.ToDec(VelratoNumberDisplayHooks.LegacyCellText(GridView1, index, G_sum))) * (OBJ.ToDec(str_ameelnisba) / 100)
 
                     Dim str_mostatmer_no As Object = OBJ.ToDec(GridView1.GetRowCellDisplayText(index, colEiadaNo))
 
@@ -186,7 +186,7 @@ Partial Public Class FrmSickFatora
                     Dim str_mostatmer_nisba As String = GetHospitalValue(str_thisEiada, "MostatmerNisba").ToString.Split("%")(0)
 
                     Dim total_almstmer_nisba As Object = OBJ.ToDec(0, "n3")
-                    Dim total_edf As String = SilaNumberDisplayHooks.LegacyCellText(GridView1, index, G_sum)
+                    Dim total_edf As String = VelratoNumberDisplayHooks.LegacyCellText(GridView1, index, G_sum)
                     If mostatmer_num <> 0 Then
                         ' The investor share is taken only from what is left after the doctor
                         ' share. For example, with a line sum of 200, a doctor share of 70 and an

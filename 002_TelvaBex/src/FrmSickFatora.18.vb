@@ -16,7 +16,7 @@ Partial Public Class FrmSickFatora
         For RHandle = 0 To GridView1.RowCount - 1
             Dim Enr As Object = OBJ.ToDec(GridView1.GetRowCellDisplayText(RHandle, colEiadaNo))
             Dim ItemName As String = GridView1.GetRowCellDisplayText(RHandle, colItemName)
-            Dim ItemSar As Object = OBJ.ToDec(SilaNumberDisplayHooks.LegacyCellText(GridView1, RHandle, G_ItemSar))
+            Dim ItemSar As Object = OBJ.ToDec(VelratoNumberDisplayHooks.LegacyCellText(GridView1, RHandle, G_ItemSar))
             ' CallNisba is read as text and only the part before the first "%" is used, so "15%"
             ' gives 15. It is read again for every row.
             Dim Nsba As String = OBJ.GetValue("SELECT CallNisba FROM TblDoctor WHERE DocNo=" & OBJ.ToDec(DocNo.Text) & " ", "CallNisba").ToString.Split("%")(0)

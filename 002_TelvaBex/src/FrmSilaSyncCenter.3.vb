@@ -50,7 +50,7 @@ Partial Public Class FrmSilaSyncCenter
 
     Private Function AskBatch(question As String) As Boolean
         If TestAskBatch IsNot Nothing Then Return TestAskBatch(question)
-        Return SilaOfflineDialogs.AskOne(Me, "اعتماد المستندات", question, "متابعة", "رجوع", True, SilaOfflineDialogs.DialogIcon.Warning)
+        Return VelratoOfflineDialogs.AskOne(Me, "اعتماد المستندات", question, "متابعة", "رجوع", True, VelratoOfflineDialogs.DialogIcon.Warning)
     End Function
 
     Private Function ApproveOne(connection As String, actor As Long, id As Guid) As SilaWebRequests.SilaWebBatchApproveResult

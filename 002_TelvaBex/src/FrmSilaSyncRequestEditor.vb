@@ -204,7 +204,7 @@ Public Class FrmSilaSyncRequestEditor
         Dim owner As String = SilaWebSyncCenterService.TextOf(row, "UserName")
         Dim prompt As String = "سيُرسل «" & _details.KindLabel & "» طلبًا جديدًا باسم مستخدم الويب «" & owner & "» (بصلاحياته ودفاتره)، وتُسجَّل أنت منفّذًا في السجل." & vbCrLf &
                                "الطلب الأصلي يصير «ملغى (أُعيد)» ويبقى في السجل. متابعة؟"
-        If Not SilaOfflineDialogs.AskOne(Me, "تعديل وإعادة", prompt, "متابعة", "رجوع", True, SilaOfflineDialogs.DialogIcon.Question) Then Return
+        If Not VelratoOfflineDialogs.AskOne(Me, "تعديل وإعادة", prompt, "متابعة", "رجوع", True, VelratoOfflineDialogs.DialogIcon.Question) Then Return
 
         Try
             ' NewRequestID is set and the dialog closes with OK only on success. On any failure

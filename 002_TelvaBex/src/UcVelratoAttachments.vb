@@ -396,7 +396,7 @@ Public Class UcVelratoAttachments
             Return
         End If
         Try
-            VelratoArchiveLauncher.Open(FindForm(), boundType, boundId, boundTitle, boundSource, False, Nothing)
+            SilaArchiveLauncher.Open(FindForm(), boundType, boundId, boundTitle, boundSource, False, Nothing)
             ReloadAsync()
         Catch ex As Exception
             ShowError(ex)

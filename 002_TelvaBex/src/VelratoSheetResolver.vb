@@ -173,7 +173,7 @@ ORDER BY s.SheetName, s.SheetID",
 FROM TblSheet s
 WHERE ISNULL(s.Del, 0) <> 1
   AND s.DocumentType IN (" & inList & ")
-ORDER BY " & VelratoDocumentTypeNames.DisplayOrderSql("s.DocumentType") & ", s.SheetID",
+ORDER BY " & SilaDocumentTypeNames.DisplayOrderSql("s.DocumentType") & ", s.SheetID",
             New SqlParameter() {},
             logContext
         ), logContext)
