@@ -1,4 +1,5 @@
 Imports DevExpress.Skins
+Imports DevExpress.XtraEditors
 Imports Newtonsoft.Json
 
 Imports System.Web

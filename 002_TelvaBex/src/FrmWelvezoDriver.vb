@@ -1,5 +1,6 @@
 Imports System.Drawing.Printing
 Imports DevExpress.XtraEditors.Controls
+Imports DevExpress.XtraEditors
 Imports DevExpress.XtraGrid
 Imports DevExpress.XtraGrid.Columns
 Imports ZaldaTor.Core
