@@ -100,7 +100,7 @@ Public Module JsonActivationHelper
             Dim currentFingerprint As String = SilaActivationRuntime.GetCurrentDeviceFingerprint()
             ' The serial must bind to this device. With verified evidence, an empty fingerprint is
             ' also refused.
-            If VelratoDeviceBindingPolicy.Evaluate(System_Serial, currentFingerprint, True) <> SilaDeviceBindingResult.Match OrElse
+            If VelratoDeviceBindingPolicy.Evaluate(System_Serial, currentFingerprint, True) <> SilaDeviceBindingStatus.Matched OrElse
                     (verifiedMachineEvidence AndAlso String.IsNullOrWhiteSpace(currentFingerprint)) Then
                 Throw New InvalidOperationException("Current device identity could not be verified.")
             End If
@@ -345,7 +345,7 @@ Public Module JsonActivationHelper
                    VelratoDeviceBindingPolicy.Evaluate(
                         current.System_Serial,
                         SilaActivationRuntime.GetCurrentDeviceFingerprint(),
-                        True) <> SilaDeviceBindingResult.Match Then
+                        True) <> SilaDeviceBindingStatus.Matched Then
                     Return False
                 End If
 
@@ -466,7 +466,7 @@ Public Module JsonActivationHelper
             Dim model = DeserializePayload(bytes)
             Return model IsNot Nothing AndAlso model.IsMachineProtected AndAlso
                 VelratoDeviceBindingPolicy.Evaluate(model.System_Serial, SilaActivationRuntime.GetCurrentDeviceFingerprint(), True) =
-                    SilaDeviceBindingResult.Match AndAlso IsSemanticallyValidModel(model)
+                    SilaDeviceBindingStatus.Matched AndAlso IsSemanticallyValidModel(model)
         Catch
             Return False
         End Try
@@ -483,7 +483,7 @@ Public Module JsonActivationHelper
                    VelratoDeviceBindingPolicy.Evaluate(
                        model.System_Serial,
                        SilaActivationRuntime.GetCurrentDeviceFingerprint(),
-                       True) = SilaDeviceBindingResult.Match AndAlso
+                       True) = SilaDeviceBindingStatus.Matched AndAlso
                    IsRecoverablePayload(bytes)
         Catch
             Return False

@@ -82,21 +82,21 @@ Public Class UcMedicalPatientFile
     End Sub
 
     Private Function SelectedKind() As Integer
-        If KindVisits.Checked Then Return CInt(MedicalPatientFileKind.Visit)
-        If KindAdmissions.Checked Then Return CInt(MedicalPatientFileKind.Admission)
-        If KindInvoices.Checked Then Return CInt(MedicalPatientFileKind.Invoice)
-        If KindResults.Checked Then Return CInt(MedicalPatientFileKind.Result)
-        If KindAttachments.Checked Then Return CInt(MedicalPatientFileKind.Attachment)
+        If KindVisits.Checked Then Return CInt(MedicalPatientFileKind.Visits)
+        If KindAdmissions.Checked Then Return CInt(MedicalPatientFileKind.Admissions)
+        If KindInvoices.Checked Then Return CInt(MedicalPatientFileKind.Invoices)
+        If KindResults.Checked Then Return CInt(MedicalPatientFileKind.Results)
+        If KindAttachments.Checked Then Return CInt(MedicalPatientFileKind.Attachments)
         Return AllKinds
     End Function
 
     Private Shared Function KindCaption(ByVal kind As Integer) As String
         Select Case kind
-            Case MedicalPatientFileKind.Visit : Return "زيارة"
-            Case MedicalPatientFileKind.Admission : Return "دخول"
-            Case MedicalPatientFileKind.Invoice : Return "فاتورة"
-            Case MedicalPatientFileKind.Result : Return "نتيجة"
-            Case MedicalPatientFileKind.Attachment : Return "مرفق"
+            Case MedicalPatientFileKind.Visits : Return "زيارة"
+            Case MedicalPatientFileKind.Admissions : Return "دخول"
+            Case MedicalPatientFileKind.Invoices : Return "فاتورة"
+            Case MedicalPatientFileKind.Results : Return "نتيجة"
+            Case MedicalPatientFileKind.Attachments : Return "مرفق"
             Case Else : Return ""
         End Select
     End Function

@@ -95,10 +95,10 @@ Public NotInheritable Class VelratoDeviceBindingPolicy
         Dim current As String = If(currentFingerprint, String.Empty).Trim()
 
         If stored.Length = 0 Then Return SilaDeviceBindingStatus.VerificationRequired
-        If current.Length = 0 Then Return If(isMachineProtected, SilaDeviceBindingStatus.Match, SilaDeviceBindingStatus.Mismatch)
+        If current.Length = 0 Then Return If(isMachineProtected, SilaDeviceBindingStatus.Matched, SilaDeviceBindingStatus.Mismatch)
         If Not String.Equals(stored, current, StringComparison.OrdinalIgnoreCase) Then Return SilaDeviceBindingStatus.Mismatch
         ' Matching fingerprints give Mixed rather than Match when the machine is not protected.
-        Return If(isMachineProtected, SilaDeviceBindingStatus.Match, SilaDeviceBindingStatus.Mixed)
+        Return If(isMachineProtected, SilaDeviceBindingStatus.Matched, SilaDeviceBindingStatus.Mixed)
     End Function
 End Class
 
