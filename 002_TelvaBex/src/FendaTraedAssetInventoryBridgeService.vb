@@ -51,7 +51,7 @@ Public Module FendaTraedAssetInventoryBridgeService
                                                 & "AND ISNULL(i.ItemHasSlahia,0)=0 AND ISNULL(i.ItemHasSerialNumber,0)=0")
         ' A count other than 1 covers both a missing or excluded item and more than one default
         ' unit. Quantities are stored unconverted, so the unit coefficient must be exactly 1.
-        If dt.Rows.Count <> 1 OrElse ToDecimalSafe(dt.Rows(0)("UnitKmia")) <> 1D Then
+        If dt.Rows.Count <> 1 OrElse FendaTraedAssetService.ToDecimalSafe(dt.Rows(0)("UnitKmia")) <> 1D Then
             Throw New InvalidOperationException("يلزم صنف مخزني فعال بوحدة افتراضية واحدة ومعاملها 1. الأصناف المتتبعة بالصلاحية أو التسلسل تحتاج مستندًا يتضمن بيانات التتبع.")
         End If
         Return dt.Rows(0)
@@ -69,8 +69,8 @@ Public Module FendaTraedAssetInventoryBridgeService
             Throw New InvalidOperationException("المخزن غير موجود.")
         End If
         If UserDr IsNot Nothing AndAlso UserDr.Table.Columns.Contains("StoreID") AndAlso UserDr.Table.Columns.Contains("ChangeStore") Then
-            Dim userStore = ToLong(UserDr("StoreID"))
-            If userStore > 0 AndAlso ToLong(UserDr("ChangeStore")) = 0 AndAlso userStore <> storeId Then
+            Dim userStore = FendaTraedAssetService.ToLong(UserDr("StoreID"))
+            If userStore > 0 AndAlso FendaTraedAssetService.ToLong(UserDr("ChangeStore")) = 0 AndAlso userStore <> storeId Then
                 Throw New UnauthorizedAccessException("المخزن خارج نطاق صلاحيات المستخدم.")
             End If
         End If
@@ -85,8 +85,8 @@ Public Module FendaTraedAssetInventoryBridgeService
                                          ByRef sheetId As Long, Optional exactAmount As Decimal? = Nothing) As String
         RequireBridgeAccess(storeId)
         Dim itemRow = GetItemInfo(itemId)
-        Dim unitId = ToLong(itemRow("UnitID"))
-        Dim unitCoefficient = ToDecimalSafe(itemRow("UnitKmia"))
+        Dim unitId = FendaTraedAssetService.ToLong(itemRow("UnitID"))
+        Dim unitCoefficient = FendaTraedAssetService.ToDecimalSafe(itemRow("UnitKmia"))
         ' exactAmount lets the caller fix the total so it does not drift from quantity × unit
         ' cost. For example, a carrying value of 500 over 3 units gives 166.667 each, and 3 ×
         ' 166.667 = 500.001. Without an override, a product of 0.0025 rounds to 0.003 here.
@@ -96,7 +96,7 @@ Public Module FendaTraedAssetInventoryBridgeService
         ' documents that are not deleted and not waiting, excluding sheets that stop movement and
         ' the listed document types. It must come before any insert so that a shortfall leaves
         ' nothing written.
-        If documentTypeNumber = 15 AndAlso ToDecimalSafe(FendaTraedAssetUnitOfWork.Value("SELECT ISNULL(SUM(ISNULL(h.KmiaShra,0)-ISNULL(h.KmiaPay,0)),0) Balance " _
+        If documentTypeNumber = 15 AndAlso FendaTraedAssetService.ToDecimalSafe(FendaTraedAssetUnitOfWork.Value("SELECT ISNULL(SUM(ISNULL(h.KmiaShra,0)-ISNULL(h.KmiaPay,0)),0) Balance " _
                                                                                         & "FROM dbo.TblFatoraHaraka h JOIN dbo.TblFatora f ON f.FatoraID=h.FatoraID AND f.DocumentType=h.DocumentType " _
                                                                                         & "JOIN dbo.TblSheet s ON s.SheetID=h.DocumentType WHERE h.ItemID=" & itemId _
                                                                                         & " AND h.StoreID=" & storeId & " AND ISNULL(f.Del,0)<>1 AND ISNULL(f.DocumentWait,1)<>1 " _
@@ -105,33 +105,33 @@ Public Module FendaTraedAssetInventoryBridgeService
         End If
         Dim sheet = ResolveFatoraSheet(documentTypeNumber)
         If sheet Is Nothing Then Return "لا يوجد دفتر مخزني مناسب لنوع الحركة رقم " & documentTypeNumber & "."
-        sheetId = ToLong(sheet("SheetID"))
+        sheetId = FendaTraedAssetService.ToLong(sheet("SheetID"))
         Dim tableName = Convert.ToString(sheet("TblNoName"))
         Dim ensureNo = EnsureFatoraNoTable(tableName, "FatoraID")
         If ensureNo.Trim <> "" Then Return ensureNo
         Dim safeTableName = tableName.Replace("]", "]]")
-        Dim saveUser = ToLong(User)
+        Dim saveUser = FendaTraedAssetService.ToLong(User)
         ' Inserting into the sheet's sequence table is what allocates the new FatoraID, so each
         ' sheet numbers its own documents.
         fatoraId = FendaTraedAssetUnitOfWork.InsertIdentity("INSERT INTO [dbo].[" & safeTableName & "](SaveUser) VALUES(@saveUser)", "FatoraID",
                                                            New SqlParameter("@saveUser", SqlDbType.BigInt) With {.Value = saveUser})
         If fatoraId = 0 Then Return "لم يتم إنشاء رقم للمستند المخزني."
-        Dim currencyId = ToLong(SysCurrID)
+        Dim currencyId = FendaTraedAssetService.ToLong(SysCurrID)
         If currencyId <= 0 Then Return "العملة الأساسية غير محددة."
         If Not FendaTraedAssetUnitOfWork.Exists("SELECT 1 FROM dbo.TblCurrency WHERE CurrID=" & currencyId) Then Return "العملة الأساسية غير موجودة."
-        Dim treeCostId = ToLong(sheet("FatoraTreeCostID"))
-        If storeId = 0 Then storeId = ToLong(sheet("FatoraStoreID"))
+        Dim treeCostId = FendaTraedAssetService.ToLong(sheet("FatoraTreeCostID"))
+        If storeId = 0 Then storeId = FendaTraedAssetService.ToLong(sheet("FatoraStoreID"))
         ' SaveDate and SaveTime record when the row was written, and DocumentDate carries the
         ' caller's date. The invariant format keeps the time as HH:mm:ss under any UI culture.
-        Dim dateText = SqlDate(Date.Today)
+        Dim dateText = FendaTraedAssetService.SqlDate(Date.Today)
         Dim timeText = Date.Now.ToString("HH:mm:ss", CultureInfo.InvariantCulture)
         ' The DocumentType column receives the sheet id, not the type number. The balance query
         ' above joins TblSheet on exactly that. All four total columns get the same amount at an
         ' exchange rate of 1.
         Dim sql = "INSERT INTO TblFatora(FatoraID, DocumentType, TreeCostID, DocumentDate, DocumentWait, StoreID, SaveUser, SaveDate, SaveTime, " _
                   & "CurrID, CurrSarf, FatoraNote, Del, FatoraTotal,CurrFatoraTotal,FatoraAlsafy,CurrFatoraAlsafy) VALUES(" _
-                  & fatoraId & ", " & sheetId & ", " & treeCostId & ", " & SqlDate(documentDate) & ", 0, " & storeId & ", " & saveUser & ", " _
-                  & dateText & ", '" & timeText & "', " & currencyId & ", 1, " & SqlText(note) & ", 0," _
+                  & fatoraId & ", " & sheetId & ", " & treeCostId & ", " & FendaTraedAssetService.SqlDate(documentDate) & ", 0, " & storeId & ", " & saveUser & ", " _
+                  & dateText & ", '" & timeText & "', " & currencyId & ", 1, " & FendaTraedAssetService.SqlText(note) & ", 0," _
                   & amount.ToString(CultureInfo.InvariantCulture) & "," & amount.ToString(CultureInfo.InvariantCulture) & "," & amount.ToString(CultureInfo.InvariantCulture) & "," & amount.ToString(CultureInfo.InvariantCulture) & ")"
         Dim insertHeader = FendaTraedAssetUnitOfWork.Execute(sql)
         If insertHeader.Trim <> "" Then Return insertHeader
@@ -149,9 +149,9 @@ Public Module FendaTraedAssetInventoryBridgeService
         ' two can therefore differ by the rounding remainder.
         Dim detailSql = "INSERT INTO TblFatoraHaraka(FatoraID, DocumentType, TreeCostID, ItemID, ItemName, UnitID, UnitKmia, FatoraKmia, Kmia, KmiaShra, KmiaPay, " _
                         & "CurrSar, Sar, Sum, ItemCost, CurrID, CurrSarf, StoreID, HideRow, Note) VALUES(" _
-                        & fatoraId & ", " & sheetId & ", " & treeCostId & ", " & itemId & ", " & SqlText(itemName) & ", " & unitId & ", " _
+                        & fatoraId & ", " & sheetId & ", " & treeCostId & ", " & itemId & ", " & FendaTraedAssetService.SqlText(itemName) & ", " & unitId & ", " _
                         & kmia & ", " & qty & ", " & qty & ", " & buy & ", " & sell & ", " _
-                        & cost & ", " & cost & ", " & totalText & ", " & cost & ", " & currencyId & ", 1, " & storeId & ", 0, " & SqlText(note) & ")"
+                        & cost & ", " & cost & ", " & totalText & ", " & cost & ", " & currencyId & ", 1, " & storeId & ", 0, " & FendaTraedAssetService.SqlText(note) & ")"
         Dim insertDetail = FendaTraedAssetUnitOfWork.Execute(detailSql)
         If insertDetail.Trim <> "" Then Return insertDetail
         ' This runs on the same connection and transaction so that the refresh sees the rows just
@@ -187,7 +187,7 @@ Public Module FendaTraedAssetInventoryBridgeService
         ' A cost of zero or less falls back to the item's stored ItemCost.
         If unitCost <= 0 Then
             Dim item = GetItemInfo(itemId)
-            If item IsNot Nothing Then unitCost = ToDecimalSafe(item("ItemCost"))
+            If item IsNot Nothing Then unitCost = FendaTraedAssetService.ToDecimalSafe(item("ItemCost"))
         End If
         If unitCost <= 0 Then result.ErrorMessage = "تكلفة الصنف غير محددة." : Return result
         Dim amount = Math.Round(quantity * unitCost, 3)
@@ -202,7 +202,7 @@ Public Module FendaTraedAssetInventoryBridgeService
             acquisitionDate, "تحويل صنف مخزني إلى أصل ثابت: " & assetName, 0, 0, True)
         If Not result.Success Then Return result
         Dim itemRow = GetItemInfo(itemId)
-        Dim unitId = If(itemRow Is Nothing, 0L, ToLong(itemRow("UnitID")))
+        Dim unitId = If(itemRow Is Nothing, 0L, FendaTraedAssetService.ToLong(itemRow("UnitID")))
         Dim status = If(startActive, "Active", "InStoreNotInUse")
         ' An asset that does not start active gets no active date and stays InStoreNotInUse.
         Dim activeDate As Date? = If(startActive, acquisitionDate, CType(Nothing, Date?))
@@ -211,7 +211,7 @@ Public Module FendaTraedAssetInventoryBridgeService
                                usefulLifeMonths, salvageValue, 0, assetTreeId, accumDepTreeId, depExpenseTreeId,
                                gainTreeId, lossTreeId, inventoryTreeId, 0, storeId, "", itemId, unitId, note, assetId)
         If error1.Trim <> "" Then result.Success = False : result.ErrorMessage = error1 : Return result
-        Dim userId = ToLong(User)
+        Dim userId = FendaTraedAssetService.ToLong(User)
         If assetId = 0 Then Throw New InvalidOperationException("لم يتم استرجاع رقم الأصل المحفوظ.")
         ' The movement carries the journal (QaidID) and the stock document together, so either one
         ' can be traced from the asset.
@@ -220,13 +220,13 @@ Public Module FendaTraedAssetInventoryBridgeService
                                  result.DocumentType, result.DocumentID)
         If error2.Trim <> "" Then result.Success = False : result.ErrorMessage = error2 : Return result
         FendaTraedAssetUnitOfWork.Execute("UPDATE TblFixedAsset SET OriginalCost=" & amount.ToString(Globalization.CultureInfo.InvariantCulture) & " WHERE FixedAssetID=" & assetId)
-        Dim dateText = SqlDate(Date.Today)
+        Dim dateText = FendaTraedAssetService.SqlDate(Date.Today)
         Dim timeText = Date.Now.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
         ' MovementID is 0. The stock document id goes into both LinkIDNumber and FatoraID, and the
         ' sheet id goes into DocumentType.
         error2 = FendaTraedAssetUnitOfWork.Execute("INSERT INTO TblFixedAssetLink(FixedAssetID, MovementID, LinkType, LinkTable, LinkIDNumber, QaidID, QaidDocumentType, QaidDocumentID, FatoraID, DocumentType, LinkNote, SaveUser, SaveDate, SaveTime, Del) VALUES(" _
         & assetId & ", 0, N'AcquireFromInventory', N'TblFatora', " & stockFatoraId & ", " & result.QaidID & ", " & result.DocumentType & ", " & result.DocumentID & ", " _
-        & stockFatoraId & ", " & stockSheetId & ", " & SqlText(note) & ", " & userId & ", " & dateText & ", '" & timeText & "', 0)")
+        & stockFatoraId & ", " & stockSheetId & ", " & FendaTraedAssetService.SqlText(note) & ", " & userId & ", " & dateText & ", '" & timeText & "', 0)")
         If error2.Trim <> "" Then result.Success = False : result.ErrorMessage = error2 : Return result
         Return result
     End Function
@@ -256,14 +256,14 @@ Public Module FendaTraedAssetInventoryBridgeService
         ' Example: CapitalizedCost 1,000, DisposedCost 200 and accumulated depreciation 300 give
         ' an opening cost of 800 and a carrying value of 500. A negative carrying value is raised
         ' to 0.
-        Dim openingCost = ToDecimalSafe(row("CapitalizedCost")) - ToDecimalSafe(row("DisposedCost"))
-        Dim accumulated = ToDecimalSafe(row("AccumulatedDepreciation"))
+        Dim openingCost = FendaTraedAssetService.ToDecimalSafe(row("CapitalizedCost")) - FendaTraedAssetService.ToDecimalSafe(row("DisposedCost"))
+        Dim accumulated = FendaTraedAssetService.ToDecimalSafe(row("AccumulatedDepreciation"))
         Dim carrying = Math.Round(openingCost - accumulated, 3)
         If carrying < 0 Then carrying = 0D
-        Dim assetTreeId = ToLong(row("AssetTreeID"))
-        Dim accumDepTreeId = ToLong(row("AccumDepTreeID"))
-        Dim inventoryTreeId = ToLong(row("InventoryTreeID"))
-        Dim treeCostId = ToLong(row("TreeCostID"))
+        Dim assetTreeId = FendaTraedAssetService.ToLong(row("AssetTreeID"))
+        Dim accumDepTreeId = FendaTraedAssetService.ToLong(row("AccumDepTreeID"))
+        Dim inventoryTreeId = FendaTraedAssetService.ToLong(row("InventoryTreeID"))
+        Dim treeCostId = FendaTraedAssetService.ToLong(row("TreeCostID"))
         If assetTreeId = 0 OrElse accumDepTreeId = 0 OrElse inventoryTreeId = 0 Then
             result.ErrorMessage = "حسابات الأصل/مجمع الإهلاك/المخزون غير مكتملة." : Return result
         End If
@@ -285,17 +285,17 @@ Public Module FendaTraedAssetInventoryBridgeService
         If Not result.Success Then Return result
         ' GetItemInfo throws when the item no longer qualifies, so no Nothing check is needed
         ' here.
-        Dim unitId = ToLong(GetItemInfo(itemId)("UnitID"))
+        Dim unitId = FendaTraedAssetService.ToLong(GetItemInfo(itemId)("UnitID"))
         Dim error1 = AddMovement(assetId, "TransferToInventory", transferDate, openingCost, accumulated, carrying, 0,
                                  quantity, result.QaidID, stockFatoraId, stockSheetId, storeId, itemId, unitId,
                                  treeCostId, True, note, result.DocumentType, result.DocumentID)
         If error1.Trim <> "" Then result.Success = False : result.ErrorMessage = error1 : Return result
-        Dim userId = ToLong(User)
-        Dim dateText = SqlDate(Date.Today)
+        Dim userId = FendaTraedAssetService.ToLong(User)
+        Dim dateText = FendaTraedAssetService.SqlDate(Date.Today)
         Dim timeText = Date.Now.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
         error1 = FendaTraedAssetUnitOfWork.Execute("INSERT INTO TblFixedAssetLink(FixedAssetID, MovementID, LinkType, LinkTable, LinkIDNumber, QaidID, QaidDocumentType, QaidDocumentID, FatoraID, DocumentType, LinkNote, SaveUser, SaveDate, SaveTime, Del) VALUES(" _
             & assetId & ", 0, N'TransferToInventory', N'TblFatora', " & stockFatoraId & ", " & result.QaidID & ", " & result.DocumentType & ", " & result.DocumentID & ", " _
-            & stockFatoraId & ", " & stockSheetId & ", " & SqlText(note) & ", " & userId & ", " & dateText & ", '" & timeText & "', 0)")
+            & stockFatoraId & ", " & stockSheetId & ", " & FendaTraedAssetService.SqlText(note) & ", " & userId & ", " & dateText & ", '" & timeText & "', 0)")
         If error1.Trim <> "" Then result.Success = False : result.ErrorMessage = error1 : Return result
         Return result
     End Function

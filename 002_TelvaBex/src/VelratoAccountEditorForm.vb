@@ -598,7 +598,7 @@ Friend Class VelratoAccountEditorForm
         TreeList1.HideFindPanel()
         TreeList1.OptionsView.AutoWidth = True
         TreeList1.OptionsView.ShowAutoFilterRow = _chart
-        TreeList1.OptionsView.ShowFilterPanelMode = ShowFilterPanelMode.Never
+        TreeList1.OptionsView.ShowFilterPanelMode = DevExpress.XtraTreeList.ShowFilterPanelMode.Never
         TreeList1.OptionsFilter.AllowAutoFilterConditionChange = DefaultBoolean.False
         colTreeName.OptionsFilter.AutoFilterCondition = AutoFilterCondition.Contains
         For Each hidden As TreeListColumn In {colTreeNumDoted, colTreeGroup, colMobileNo, colTreeNote, colFirstTreeMelsavel, colTreeCostName}

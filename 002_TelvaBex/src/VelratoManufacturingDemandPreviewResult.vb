@@ -3,7 +3,7 @@
 ''' sale lines behind them, the returns to settle, what was skipped and why, and a snapshot of the
 ''' source rows that CreateDraft compares before it writes.
 ''' </summary>
-Public NotInheritable Class VelratoManufacturingDemandPreviewResult
+Partial Public NotInheritable Class VelratoManufacturingDemandPreviewResult
     Public Property Selection As VelratoManufacturingDemandSelection
     Public Property Mode As SilaManufacturingDemandMode
     Public Property CutoffDate As Date

@@ -240,7 +240,7 @@ Public NotInheritable Class VelratoPurchaseMatchService
                 Dim invoicePrice As Decimal = ToDec(row("InvoicePrice"))
 
                 Dim lineOverride As VelratoPurchaseLineOverride =
-                    pricing(ToLong(row("TargetLineID")))
+                    pricing(FendaTraedAssetService.ToLong(row("TargetLineID")))
                 If lineOverride IsNot Nothing Then _
                     invoicePrice = Decimal.Round(lineOverride.BasePrice, 6)
 
@@ -253,11 +253,11 @@ Public NotInheritable Class VelratoPurchaseMatchService
                 result.Variances.Add(New VelratoPurchaseVariance() With {
                     .InvoiceDocType = invoiceDocType,
                     .InvoiceFatoraID = invoiceFatoraId,
-                    .InvoiceLineID = ToLong(row("TargetLineID")),
-                    .OrderDocType = ToLong(row("SourceDocType")),
-                    .OrderFatoraID = ToLong(row("SourceFatoraID")),
-                    .OrderLineID = ToLong(row("SourceLineID")),
-                    .ItemID = ToLong(row("ItemID")),
+                    .InvoiceLineID = FendaTraedAssetService.ToLong(row("TargetLineID")),
+                    .OrderDocType = FendaTraedAssetService.ToLong(row("SourceDocType")),
+                    .OrderFatoraID = FendaTraedAssetService.ToLong(row("SourceFatoraID")),
+                    .OrderLineID = FendaTraedAssetService.ToLong(row("SourceLineID")),
+                    .ItemID = FendaTraedAssetService.ToLong(row("ItemID")),
                     .ItemName = Convert.ToString(row("ItemName"), CultureInfo.InvariantCulture).Trim(),
                     .Kind = VelratoPurchaseVarianceKind.Price,
                     .OrderedPrice = orderPrice,
@@ -275,8 +275,8 @@ Public NotInheritable Class VelratoPurchaseMatchService
             ' حسب سياسة الفوترة للأمر.
             For Each group In links.AsEnumerable() _
                 .Select(Function(row) New SilaDocumentKey(
-                                    ToLong(row("SourceDocType")),
-                                    ToLong(row("SourceFatoraID")))) _
+                                    FendaTraedAssetService.ToLong(row("SourceDocType")),
+                                    FendaTraedAssetService.ToLong(row("SourceFatoraID")))) _
                 .Distinct().ToList()
 
                 ' The billing policy is read per order book, so orders on one invoice may use
@@ -291,12 +291,12 @@ Public NotInheritable Class VelratoPurchaseMatchService
                     .ToDictionary(Function(item) item.LineID)
 
                 Dim groupRows = links.AsEnumerable().Where(
-                    Function(row) ToLong(row("SourceDocType")) = group.DocType AndAlso
-                                  ToLong(row("SourceFatoraID")) =
+                    Function(row) FendaTraedAssetService.ToLong(row("SourceDocType")) = group.DocType AndAlso
+                                  FendaTraedAssetService.ToLong(row("SourceFatoraID")) =
                                         group.FatoraID)
                 For Each orderLineId In _
                     groupRows.Select(
-                        Function(row) ToLong(row("SourceLineID"))) _
+                        Function(row) FendaTraedAssetService.ToLong(row("SourceLineID"))) _
                     .Distinct().ToList()
 
                     Dim progress As VelratoOrderLineProgress = Nothing
@@ -315,8 +315,8 @@ Public NotInheritable Class VelratoPurchaseMatchService
                     Dim baseBilled As Decimal = progress.BilledAll
                     For Each row In links.AsEnumerable().Where(
                         Function(item) _
-                            ToLong(item("SourceLineID")) = orderLineId)
-                        Dim targetLineID As Long = ToLong(row("TargetLineID"))
+                            FendaTraedAssetService.ToLong(item("SourceLineID")) = orderLineId)
+                        Dim targetLineID As Long = FendaTraedAssetService.ToLong(row("TargetLineID"))
                         Dim lineOverride As VelratoPurchaseLineOverride =
                             pricing(targetLineID)
                         ' An override replaces the saved quantity only when the invoice line links
@@ -325,7 +325,7 @@ Public NotInheritable Class VelratoPurchaseMatchService
                         ' them.
                         If lineOverride Is Nothing OrElse
                            links.AsEnumerable().Count(
-                               Function(item) ToLong(item("TargetLineID")) _
+                               Function(item) FendaTraedAssetService.ToLong(item("TargetLineID")) _
                                               = targetLineID) <> 1 _
                             Then Continue For
 
@@ -346,11 +346,11 @@ Public NotInheritable Class VelratoPurchaseMatchService
                     Dim representative As DataRow =
                         links.AsEnumerable().First(
                             Function(row) _
-                                ToLong(row("SourceLineID")) = orderLineId)
+                                FendaTraedAssetService.ToLong(row("SourceLineID")) = orderLineId)
                     result.Variances.Add(New VelratoPurchaseVariance() With {
                     .InvoiceDocType = invoiceDocType,
                     .InvoiceFatoraID = invoiceFatoraId,
-                    .InvoiceLineID = ToLong(representative("TargetLineID")),
+                    .InvoiceLineID = FendaTraedAssetService.ToLong(representative("TargetLineID")),
                     .OrderDocType = group.DocType,
                     .OrderFatoraID = group.FatoraID,
                     .OrderLineID = orderLineId,
