@@ -207,7 +207,7 @@ Public NotInheritable Class SilaReportOutputPolicy
 
     Private Shared Function IsInvoiceDetailBatchSendAllConfirmed(plan As SilaQueryPlan) As Boolean
         If Not IsInvoiceDetailBatchQuery(plan) OrElse plan.Filters Is Nothing Then Return False
-        For Each filter In plan.Filters
+        For Each filter As VelratoPlanFilter In plan.Filters
             ' Only the text "true", case-insensitive, confirms; "1" or "yes" do not.
             If filter IsNot Nothing AndAlso String.Equals(If(filter.Field, ""), "_invoice_batch_send_all", StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(If(filter.Value, ""), "true", StringComparison.OrdinalIgnoreCase) Then
                 Return True
@@ -218,7 +218,7 @@ Public NotInheritable Class SilaReportOutputPolicy
 
     Private Shared Function IsReceiptDetailBatchSendAllConfirmed(plan As SilaQueryPlan) As Boolean
         If Not IsReceiptDetailBatchQuery(plan) OrElse plan.Filters Is Nothing Then Return False
-        For Each filter In plan.Filters
+        For Each filter As VelratoPlanFilter In plan.Filters
             If filter IsNot Nothing AndAlso String.Equals(If(filter.Field, ""), "_receipt_batch_send_all", StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(If(filter.Value, ""), "true", StringComparison.OrdinalIgnoreCase) Then
                 Return True
             End If

@@ -229,7 +229,7 @@ Public NotInheritable Class VelratoAccountStatementWithItemsPdfExporter
 
     Private Shared Function HasExplicitCurrencyFilter(plan As SilaQueryPlan) As Boolean
         If plan Is Nothing OrElse plan.Filters Is Nothing Then Return False
-        For Each filter In plan.Filters
+        For Each filter As VelratoPlanFilter In plan.Filters
             If filter Is Nothing Then Continue For
             Dim fieldName = If(filter.Field, "").Trim()
             If String.Equals(fieldName, "currency_id", StringComparison.OrdinalIgnoreCase) OrElse
