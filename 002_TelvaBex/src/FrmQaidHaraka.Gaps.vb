@@ -1,0 +1,18 @@
+Partial Public Class FrmQaidHaraka
+
+    ' A workspace that opens this report may limit it to the sheets in WorkspaceSheetIDs.
+    Private Function HasWorkspaceSheetScope() As Boolean
+        Return WorkspaceSheetIDs IsNot Nothing AndAlso WorkspaceSheetIDs.Any(Function(id) id > 0)
+    End Function
+
+    Private Function IsWorkspaceSheetAllowed(sheetID As Integer) As Boolean
+        Return Not HasWorkspaceSheetScope() OrElse WorkspaceSheetIDs.Contains(sheetID)
+    End Function
+
+    ' The sheet numbers are integers written with the invariant culture, so the clause carries no text from the user.
+    Private Function BuildWorkspaceSheetFilter(sheetExpression As String) As String
+        If Not HasWorkspaceSheetScope() Then Return String.Empty
+        Dim ids = WorkspaceSheetIDs.Where(Function(id) id > 0).Distinct().Select(Function(id) id.ToString(Globalization.CultureInfo.InvariantCulture))
+        Return " AND " & sheetExpression & " IN (" & String.Join(",", ids) & ")"
+    End Function
+End Class
