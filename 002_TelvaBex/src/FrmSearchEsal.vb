@@ -71,7 +71,7 @@ Public Class FrmSearchEsal
     Private Function GetWorkspaceRibbonCommand(docType As Integer) As SilaWorkspaceRibbonCommand
         If WorkspaceRibbonCommands Is Nothing Then Return Nothing
 
-        For Each command In WorkspaceRibbonCommands
+        For Each command As SilaWorkspaceRibbonCommand In WorkspaceRibbonCommands
             If command IsNot Nothing AndAlso command.DocumentType = docType Then
                 Return command
             End If

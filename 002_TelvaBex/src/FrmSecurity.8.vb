@@ -153,7 +153,7 @@ Partial Public Class FrmSecurity
         ' This main form is created only to read the workspace layout, and Using disposes it.
         Using mainForm = New FrmMain()
             Dim workspaceModules = mainForm.GetWorkspacePermissionLayout()
-            For Each command In workspaceModules.
+            For Each command As VelratoWorkspaceCommandDefinition In workspaceModules.
                 SelectMany(Function(moduleDefinition) moduleDefinition.Groups).
                 SelectMany(Function(group) group.Commands)
                 Dim commandScope = RibbonPermissionScope(command.Key)

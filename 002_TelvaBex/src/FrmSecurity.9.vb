@@ -32,7 +32,7 @@ Partial Public Class FrmSecurity
         Dim pageMap As New Dictionary(Of String, Tuple(Of VelratoWorkspaceModuleDefinition, VelratoWorkspaceCommandGroupDefinition))(StringComparer.OrdinalIgnoreCase)
         For Each item In layout
             For Each group In item.Groups
-                For Each command In group.Commands
+                For Each command As VelratoWorkspaceCommandDefinition In group.Commands
                     If Not pageMap.ContainsKey(command.Key) Then pageMap.Add(command.Key, Tuple.Create(item, group))
                 Next
                 If group.SourceGroup IsNot Nothing AndAlso Not pageMap.ContainsKey(group.SourceGroup.Name) Then

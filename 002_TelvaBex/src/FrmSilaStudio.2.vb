@@ -75,7 +75,7 @@ Partial Public Class FrmSilaStudio
                 End If
                 ApplyPeriodEditors()
             End If
-            For Each filter In filters
+            For Each filter As JObject In filters
                 Dim key = CStr(filter("key"))
                 ' The date pair is edited through the period boxes, so it gets no grid row.
                 If key = periodFromKey OrElse key = periodToKey Then Continue For

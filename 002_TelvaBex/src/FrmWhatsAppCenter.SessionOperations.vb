@@ -36,7 +36,7 @@ Partial Public Class FrmWhatsAppCenter
 
     Private Sub SetSessionBusy(ByVal busy As Boolean)
         Dim commands() As DevExpress.XtraEditors.SimpleButton = {BtnCreateSession, BtnLinkExistingSession, BtnConnectSession, BtnCompleteDeletion, BtnDisconnectSession, BtnRestartSession, BtnTestSession, BtnDeleteSession, BtnRefreshStatus}
-        For Each command In commands
+        For Each command As DevExpress.XtraEditors.SimpleButton In commands
             command.Enabled = Not busy
         Next
         AdvancedGroup.Enabled = Not busy

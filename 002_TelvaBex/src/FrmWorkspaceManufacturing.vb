@@ -399,7 +399,7 @@ Partial Public Class FrmWorkspaceManufacturing
             Dim group = ResolveCommandGroup(groupDefinition, commands)
             If group Is Nothing Then Continue For
 
-            For Each command In commands
+            For Each command As VelratoWorkspaceCommandDefinition In commands
                 ' A source name that appears in more than one group is placed once. The first
                 ' group by DisplayOrder wins.
                 If Not activeSourceNames.Add(command.SourceItem.Name) Then Continue For
@@ -564,7 +564,7 @@ Partial Public Class FrmWorkspaceManufacturing
     End Function
 
     Private Function InferCommandPage(ByVal commands As IEnumerable(Of VelratoWorkspaceCommandDefinition)) As RibbonPage
-        For Each command In commands
+        For Each command As VelratoWorkspaceCommandDefinition In commands
             If command Is Nothing OrElse command.SourceItem Is Nothing Then Continue For
             Dim sourceName = command.SourceItem.Name
             ' The first command whose name matches decides the page. Commands with no match fall

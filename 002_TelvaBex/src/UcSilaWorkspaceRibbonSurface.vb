@@ -133,7 +133,7 @@ Public Class UcSilaWorkspaceRibbonSurface
                     pageCommands.Groups.Add(ribbonGroup)
                     _generatedGroups.Add(ribbonGroup)
 
-                    For Each command In commands
+                    For Each command As VelratoWorkspaceCommandDefinition In commands
                         Dim item As BarItem = CreateRibbonItem(command)
                         ribbonCommands.Items.Add(item)
                         _generatedItems.Add(item)

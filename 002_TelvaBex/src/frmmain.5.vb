@@ -193,7 +193,7 @@ Partial Public Class FrmMain
         Try
             Dim modules = BuildWorkspaceRibbonCatalog()
             For Each group In modules.SelectMany(Function(moduleDefinition) moduleDefinition.Groups)
-                For Each command In group.Commands
+                For Each command As VelratoWorkspaceCommandDefinition In group.Commands
                     ' Every command is disabled, so ExecuteWorkspaceCatalogCommand refuses
                     ' anything from this list.
                     command.Enabled = False
