@@ -167,7 +167,7 @@ Partial Public Class FrmWhatsAppCenter
 
     Private Sub ResetQueueTechnicalDetails()
         _queueTechnicalOutboxId = 0
-        For Each input In New TextEdit() {TxtDetailOutboxId, TxtDetailRequestId, TxtDetailMessageKind, TxtDetailAssignedDevice, TxtDetailProviderMessageId, TxtDetailProviderStatus, TxtDetailDiagnostic, TxtDetailCompletedUtc}
+        For Each input As TextEdit In New TextEdit() {TxtDetailOutboxId, TxtDetailRequestId, TxtDetailMessageKind, TxtDetailAssignedDevice, TxtDetailProviderMessageId, TxtDetailProviderStatus, TxtDetailDiagnostic, TxtDetailCompletedUtc}
             input.Text = String.Empty
         Next
         OutboxEventsGrid.DataSource = Nothing
@@ -527,7 +527,7 @@ Partial Public Class FrmWhatsAppCenter
     Private Sub ClearQueueDetail()
         ' Also disables the batch commands and resets the technical panel.
         _selectedQueueBatchId = Nothing
-        For Each input In New TextEdit() {TxtDetailOutboxId, TxtDetailRequestId, TxtDetailBatchId, TxtDetailRecipient, TxtDetailMessageKind, TxtDetailSource, TxtDetailAssignedDevice, TxtDetailStatus, TxtDetailAttempts, TxtDetailProviderMessageId, TxtDetailProviderStatus, TxtDetailDiagnostic, TxtDetailCreatedUtc, TxtDetailCompletedUtc}
+        For Each input As TextEdit In New TextEdit() {TxtDetailOutboxId, TxtDetailRequestId, TxtDetailBatchId, TxtDetailRecipient, TxtDetailMessageKind, TxtDetailSource, TxtDetailAssignedDevice, TxtDetailStatus, TxtDetailAttempts, TxtDetailProviderMessageId, TxtDetailProviderStatus, TxtDetailDiagnostic, TxtDetailCreatedUtc, TxtDetailCompletedUtc}
             input.Text = String.Empty
         Next
         MemoQueueUserMessage.Text = "اختر رسالة من الطابور."
