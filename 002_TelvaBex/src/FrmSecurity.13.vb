@@ -124,7 +124,7 @@ Partial Public Class FrmSecurity
         If applicationRow IsNot Nothing Then
             department.ApplicationRowID = CInt(applicationRow("ID"))
         End If
-        Dim layout = PermissionWorkbenchLayout.FirstOrDefault(Function(item) item.ModuleKey = key)
+        Dim layout = PermissionWorkbenchLayout.FirstOrDefault(Function(item) item.Key = key)
         Dim sourcePages As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         If layout IsNot Nothing Then
             sourcePages.Add(layout.SourcePageName)

@@ -198,7 +198,7 @@ Partial Public Class FrmSecurity
 
         For Each [module] In PermissionWorkbenchLayout
             For Each group In [module].Groups
-                Dim command = group.Commands.FirstOrDefault(Function(item) item.CommandName = sourceName)
+                Dim command = group.Commands.FirstOrDefault(Function(item) item.Key = sourceName)
                 If command IsNot Nothing Then
                     Return New SilaWorkspaceRouteDescriptor() With {
                         .ModuleKey = [module].Key,

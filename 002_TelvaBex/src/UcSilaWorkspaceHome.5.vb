@@ -313,7 +313,7 @@ Partial Public Class UcSilaWorkspaceHome
             ' LauncherOrder and then caption makes the first match the same every time.
             Dim shortcut As SilaWorkspaceShortcutDefinition = _personalShortcuts.Where(Function(candidate) candidate IsNot Nothing AndAlso
                                           candidate.Allowed AndAlso
-                                          candidate.Enabled).OrderBy(Function(candidate) candidate.LauncherOrder).ThenBy(Function(candidate) candidate.Caption, StringComparer.CurrentCultureIgnoreCase).
+                                          candidate.Enabled).OrderBy(Function(candidate) candidate.DisplayOrder).ThenBy(Function(candidate) candidate.Caption, StringComparer.CurrentCultureIgnoreCase).
                 FirstOrDefault(Function(candidate) candidate.Matches(filterText))
             If shortcut IsNot Nothing Then
                 e.Handled = True
@@ -330,11 +330,11 @@ Partial Public Class UcSilaWorkspaceHome
                 SelectMany(Function(group) group.Commands).
                 Where(Function(candidate) candidate IsNot Nothing AndAlso
                                           candidate.Allowed AndAlso
-                                          candidate.Enabled).OrderBy(Function(candidate) candidate.LauncherOrder).ThenBy(Function(candidate) candidate.Caption, StringComparer.CurrentCultureIgnoreCase).
+                                          candidate.Enabled).OrderBy(Function(candidate) candidate.ItemOrder).ThenBy(Function(candidate) candidate.Caption, StringComparer.CurrentCultureIgnoreCase).
                 FirstOrDefault(Function(candidate) candidate.MatchesFilter(filterText))
             ' With no match at all the key is not consumed and passes on to the next handler.
             If command Is Nothing Then
-                Dim moduleDefinition As VelratoWorkspaceModuleDefinition = _modules.OrderBy(Function(candidate) candidate.LauncherOrder).FirstOrDefault(Function(candidate) candidate.MatchesFilter(filterText))
+                Dim moduleDefinition As VelratoWorkspaceModuleDefinition = _modules.OrderBy(Function(candidate) candidate.DisplayOrder).FirstOrDefault(Function(candidate) candidate.MatchesFilter(filterText))
                 If moduleDefinition IsNot Nothing Then
                     e.Handled = True
                     e.SuppressKeyPress = True

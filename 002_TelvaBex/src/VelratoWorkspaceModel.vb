@@ -1,7 +1,7 @@
 Imports DevExpress.Utils.Svg
 Imports DevExpress.XtraBars.Ribbon
 
-Public NotInheritable Class VelratoWorkspaceModuleDefinition
+Partial Public NotInheritable Class VelratoWorkspaceModuleDefinition
     Private _tileImage As Image
     Public Sub RefreshTileImage()
         _tileImage = Nothing
@@ -54,7 +54,7 @@ Public NotInheritable Class VelratoWorkspaceCommandGroupDefinition
     Public Property Commands As New List(Of VelratoWorkspaceCommandDefinition)()
 End Class
 
-Public NotInheritable Class VelratoWorkspaceCommandDefinition
+Partial Public NotInheritable Class VelratoWorkspaceCommandDefinition
     Private _tileImage As Image
     Public Sub RefreshTileImage()
         _tileImage = Nothing
