@@ -16,7 +16,7 @@ Public NotInheritable Class ZaldaTorClientPresenter
         Select Case item.Kind
             Case SupportConversationKind.ClientMessage : Return "client"
             ' A resolution is drawn with the same key as staff messages.
-            Case SupportConversationKind.StaffMessage, SupportConversationKind.Resolution : Return "velrato"
+            Case SupportConversationKind.VelratoMessage, SupportConversationKind.Resolution : Return "velrato"
             Case SupportConversationKind.InternalNote : Return "internal"
             Case Else : Return "system"
         End Select
@@ -153,7 +153,7 @@ Public NotInheritable Class ZaldaTorClientPresenter
                     If(isVoiceMessage, "رسالة صوتية", SupportDisplayCatalog.EventType(eventType)),
                     message,
                     DateText(row, "CreatedAtUtc"),
-                    If(isClient, If(isVoiceMessage, SupportConversationKind.VoiceMessage.ToString(), SupportConversationKind.ClientMessage.ToString()), If(isStaff, If(isVoiceMessage, SupportConversationKind.VoiceMessage.ToString(), SupportConversationKind.StaffMessage.ToString()), SupportConversationKind.Timeline.ToString())),
+                    If(isClient, If(isVoiceMessage, SupportConversationKind.VoiceMessage.ToString(), SupportConversationKind.ClientMessage.ToString()), If(isStaff, If(isVoiceMessage, SupportConversationKind.VoiceMessage.ToString(), SupportConversationKind.VelratoMessage.ToString()), SupportConversationKind.SystemEvent.ToString())),
                     attachmentId,
                     If(eventId > 0, "event:" & eventId.ToString(CultureInfo.InvariantCulture) & ":shared", String.Empty),
                     If(isClient, "Client", If(isStaff, actorType, "SystemActor")))
@@ -229,12 +229,12 @@ Public NotInheritable Class ZaldaTorClientPresenter
             End If
 
             Dim visibility As String = TextValue(row, "Visibility")
-            ' A blank Visibility passes as visible. Any other value must equal ClientVisible,
+            ' A blank Visibility passes as visible. Any other value must equal SharedWithClient,
             ' ignoring case.
             If visibility.Length > 0 Then
                 If Not String.Equals(
                     visibility,
-                    SupportVisibility.ClientVisible.ToString(),
+                    SupportVisibility.SharedWithClient.ToString(),
                     StringComparison.OrdinalIgnoreCase) Then
                     Continue For
                 End If
@@ -285,7 +285,7 @@ Public NotInheritable Class ZaldaTorClientPresenter
         For Each row As DataRow In attachments.Rows
             If Not String.Equals(TextValue(row, "Kind"), SupportAttachmentKind.VoiceMessage.ToString(), StringComparison.OrdinalIgnoreCase) Then Continue For
             Dim visibility As String = TextValue(row, "Visibility")
-            If visibility.Length > 0 AndAlso Not String.Equals(visibility, SupportVisibility.ClientVisible.ToString(), StringComparison.OrdinalIgnoreCase) Then Continue For
+            If visibility.Length > 0 AndAlso Not String.Equals(visibility, SupportVisibility.SharedWithClient.ToString(), StringComparison.OrdinalIgnoreCase) Then Continue For
             Dim attachmentId As Long = LongValue(row, "AttachmentId")
             If excludedAttachmentIds IsNot Nothing AndAlso excludedAttachmentIds.Contains(attachmentId) Then Continue For
             ' Compared against the trimmed name, ignoring case. The first unconsumed row in table
@@ -339,7 +339,7 @@ Public NotInheritable Class ZaldaTorClientPresenter
 
         Dim resolvedKind As String = IfEmpty(
             itemKind,
-            If(String.Equals(actorIcon, "client", StringComparison.OrdinalIgnoreCase), SupportConversationKind.ClientMessage.ToString(), SupportConversationKind.StaffMessage.ToString()))
+            If(String.Equals(actorIcon, "client", StringComparison.OrdinalIgnoreCase), SupportConversationKind.ClientMessage.ToString(), SupportConversationKind.VelratoMessage.ToString()))
         ' Both "velrato" and "agent" icons default to Technician. Every other non-client icon
         ' becomes SystemActor.
         Dim resolvedActorType As String = IfEmpty(
@@ -399,7 +399,7 @@ Public NotInheritable Class ZaldaTorClientPresenter
         For index As Integer = result.Rows.Count - 1 To 0 Step -1
             If Not String.Equals(
                 TextValue(result.Rows(index), "Visibility"),
-                SupportVisibility.ClientVisible.ToString(),
+                SupportVisibility.SharedWithClient.ToString(),
                 StringComparison.OrdinalIgnoreCase) Then
                 result.Rows.RemoveAt(index)
             End If

@@ -246,16 +246,16 @@ Public NotInheritable Class ZaldaTorFailurePresenter
         ' retryable connection failure.
         If TypeOf exception Is TimeoutException OrElse TypeOf exception Is SocketException OrElse TypeOf exception Is ZaldaTorTransportUnavailableException OrElse
             sqlNumber = -2 OrElse sqlNumber = -1 OrElse sqlNumber = 53 OrElse sqlNumber = 258 OrElse sqlNumber = 10060 Then
-            Return Failure(SupportSubmissionFailureKind.Connection, "تعذر الاتصال بخدمة الدعم الآن.", "تحقق من الإنترنت ثم أعد المحاولة.", "SUPPORT-CONNECTION", True, False)
+            Return Failure(SupportSubmissionFailureKind.ConnectionUnavailable, "تعذر الاتصال بخدمة الدعم الآن.", "تحقق من الإنترنت ثم أعد المحاولة.", "SUPPORT-CONNECTION", True, False)
         End If
         If sqlNumber = 4060 Then
-            Return Failure(SupportSubmissionFailureKind.Database, "خدمة الدعم غير جاهزة على الخادم الحالي.", "شغّل مثبت قاعدة الدعم ثم أعد الفحص.", "SUPPORT-DATABASE", False, False)
+            Return Failure(SupportSubmissionFailureKind.DatabaseUnavailable, "خدمة الدعم غير جاهزة على الخادم الحالي.", "شغّل مثبت قاعدة الدعم ثم أعد الفحص.", "SUPPORT-DATABASE", False, False)
         End If
         If sqlNumber = 229 Then
-            Return Failure(SupportSubmissionFailureKind.Permission, "الاتصال الحالي لا يملك صلاحية استخدام خدمة الدعم.", "راجع إعدادات اتصال الدعم لدى مدير النظام.", "SUPPORT-PERMISSION", False, False)
+            Return Failure(SupportSubmissionFailureKind.PermissionDenied, "الاتصال الحالي لا يملك صلاحية استخدام خدمة الدعم.", "راجع إعدادات اتصال الدعم لدى مدير النظام.", "SUPPORT-PERMISSION", False, False)
         End If
         If sqlNumber = 2812 Then
-            Return Failure(SupportSubmissionFailureKind.Installation, "تثبيت خدمة الدعم على الخادم غير مكتمل.", "شغّل مثبت الاستضافة المشتركة ثم أعد الفحص.", "SUPPORT-INSTALLATION", False, False)
+            Return Failure(SupportSubmissionFailureKind.InstallationIncomplete, "تثبيت خدمة الدعم على الخادم غير مكتمل.", "شغّل مثبت الاستضافة المشتركة ثم أعد الفحص.", "SUPPORT-INSTALLATION", False, False)
         End If
         ' Any other exception is classified by its message text, falling back to Unexpected.
         Return FromResultDetails(exception.Message, operationName)
@@ -272,25 +272,25 @@ Public NotInheritable Class ZaldaTorFailurePresenter
             If normalized.Contains("INVALID_KEY") Then licenseMessage = "لم تتعرف خدمة الدعم على كود التفعيل المرتبط بهذا الجهاز."
             If normalized.Contains("APP_MISMATCH") Then licenseMessage = "كود التفعيل المرتبط بالدعم يخص منتجًا آخر."
             If normalized.Contains("NOT_ACTIVATED") Then licenseMessage = "كود التفعيل معروف، لكن هذا الجهاز غير مرتبط به في خدمة الدعم."
-            Return Failure(SupportSubmissionFailureKind.License, licenseMessage, "راجع بيانات التفعيل ثم حدّث الطلبات. تسجيل المشكلة والمساعدة عن بُعد يظلان متاحين.", "SUPPORT-LICENSE", False, True)
+            Return Failure(SupportSubmissionFailureKind.LicenseUnavailable, licenseMessage, "راجع بيانات التفعيل ثم حدّث الطلبات. تسجيل المشكلة والمساعدة عن بُعد يظلان متاحين.", "SUPPORT-LICENSE", False, True)
         ElseIf normalized.Contains("CUSTOMER_REQUIRED") Then
-            Return Failure(SupportSubmissionFailureKind.Customer, "تعذر تحديد العميل المرتبط بهذا الجهاز.", "راجع ربط العميل والترخيص، أو افتح RustDesk للمساعدة.", "SUPPORT-CUSTOMER", False, True)
+            Return Failure(SupportSubmissionFailureKind.CustomerUnavailable, "تعذر تحديد العميل المرتبط بهذا الجهاز.", "راجع ربط العميل والترخيص، أو افتح RustDesk للمساعدة.", "SUPPORT-CUSTOMER", False, True)
         ElseIf normalized.Contains("PERMISSION") OrElse normalized.Contains("DENIED") Then
-            Return Failure(SupportSubmissionFailureKind.Permission, "لا تسمح الصلاحية الحالية بإكمال طلب الدعم.", "راجع إعدادات الاتصال لدى مدير النظام.", "SUPPORT-PERMISSION", False, False)
+            Return Failure(SupportSubmissionFailureKind.PermissionDenied, "لا تسمح الصلاحية الحالية بإكمال طلب الدعم.", "راجع إعدادات الاتصال لدى مدير النظام.", "SUPPORT-PERMISSION", False, False)
         ElseIf normalized.Contains("INSTALLATION") OrElse normalized.Contains("COULD NOT FIND STORED PROCEDURE") Then
-            Return Failure(SupportSubmissionFailureKind.Installation, "تثبيت خدمة الدعم على الخادم غير مكتمل.", "شغّل مثبت الاستضافة المشتركة ثم أعد الفحص.", "SUPPORT-INSTALLATION", False, False)
+            Return Failure(SupportSubmissionFailureKind.InstallationIncomplete, "تثبيت خدمة الدعم على الخادم غير مكتمل.", "شغّل مثبت الاستضافة المشتركة ثم أعد الفحص.", "SUPPORT-INSTALLATION", False, False)
         ElseIf normalized.Contains("ATTACHMENT MIME OR CONTENT SIGNATURE DOES NOT MATCH") Then
-            Return Failure(SupportSubmissionFailureKind.Installation, "قاعدة الدعم تحتاج ترقية حتى تقبل الرسائل الصوتية.", "شغّل سكربت ترقية مركز التفعيل والدعم يدويًا، ثم أعد إرسال التسجيل المحفوظ.", "SUPPORT-VOICE-UPGRADE", True, False)
+            Return Failure(SupportSubmissionFailureKind.InstallationIncomplete, "قاعدة الدعم تحتاج ترقية حتى تقبل الرسائل الصوتية.", "شغّل سكربت ترقية مركز التفعيل والدعم يدويًا، ثم أعد إرسال التسجيل المحفوظ.", "SUPPORT-VOICE-UPGRADE", True, False)
         ElseIf normalized.Contains("CK_SUPPORT_ATTACHMENTS_KIND") Then
-            Return Failure(SupportSubmissionFailureKind.Installation, "قاعدة الدعم تحتاج ترقية حتى تسمح بحفظ الرسائل الصوتية.", "شغّل سكربت ترقية مركز التفعيل والدعم يدويًا، ثم أعد إرسال التسجيل المحفوظ.", "SUPPORT-VOICE-UPGRADE", True, False)
+            Return Failure(SupportSubmissionFailureKind.InstallationIncomplete, "قاعدة الدعم تحتاج ترقية حتى تسمح بحفظ الرسائل الصوتية.", "شغّل سكربت ترقية مركز التفعيل والدعم يدويًا، ثم أعد إرسال التسجيل المحفوظ.", "SUPPORT-VOICE-UPGRADE", True, False)
         ElseIf normalized.Contains("EXTENSION IS NOT ALLOWED") OrElse normalized.Contains("MIME OR CONTENT SIGNATURE") OrElse normalized.Contains("FILE NAME IS INVALID") OrElse normalized.Contains("CONTENT DOES NOT MATCH ITS DECLARED FILE TYPE") Then
-            Return Failure(SupportSubmissionFailureKind.InvalidInput, "خادم الدعم لم يقبل نوع أحد المرفقات.", "أرفق صورة أو PDF أو Word أو Excel أو ملفًا نصيًا ثم أعد الإرسال.", "SUPPORT-ATTACHMENT-TYPE", False, False)
+            Return Failure(SupportSubmissionFailureKind.Validation, "خادم الدعم لم يقبل نوع أحد المرفقات.", "أرفق صورة أو PDF أو Word أو Excel أو ملفًا نصيًا ثم أعد الإرسال.", "SUPPORT-ATTACHMENT-TYPE", False, False)
         ElseIf normalized.Contains("LIMIT REACHED") OrElse normalized.Contains("EXCEEDS") Then
-            Return Failure(SupportSubmissionFailureKind.InvalidInput, "تجاوزت مرفقات الطلب الحد المسموح (10 ملفات أو 10 ميجابايت للملف أو 50 ميجابايت للطلب).", "احذف بعض المرفقات أو افتح طلبًا جديدًا ثم أعد الإرسال.", "SUPPORT-ATTACHMENT-LIMIT", False, False)
+            Return Failure(SupportSubmissionFailureKind.Validation, "تجاوزت مرفقات الطلب الحد المسموح (10 ملفات أو 10 ميجابايت للملف أو 50 ميجابايت للطلب).", "احذف بعض المرفقات أو افتح طلبًا جديدًا ثم أعد الإرسال.", "SUPPORT-ATTACHMENT-LIMIT", False, False)
         ElseIf normalized.Contains("CLOSED OR CANCELLED") OrElse normalized.Contains("TICKET WAS NOT FOUND") OrElse normalized.Contains("WAS CHANGED, CLOSED") Then
-            Return Failure(SupportSubmissionFailureKind.InvalidInput, "هذا الطلب مغلق أو تغيّر على خادم الدعم.", "حدّث «طلباتي» ثم أعد المحاولة، أو أرسل طلبًا جديدًا.", "SUPPORT-TICKET-STATE", True, False)
+            Return Failure(SupportSubmissionFailureKind.Validation, "هذا الطلب مغلق أو تغيّر على خادم الدعم.", "حدّث «طلباتي» ثم أعد المحاولة، أو أرسل طلبًا جديدًا.", "SUPPORT-TICKET-STATE", True, False)
         ElseIf normalized.Contains("REQUIRED") OrElse normalized.Contains("غير صالح") OrElse normalized.Contains("مطلوب") Then
-            Return Failure(SupportSubmissionFailureKind.InvalidInput, If(String.IsNullOrWhiteSpace(errorMessage), "بيانات طلب الدعم غير مكتملة.", errorMessage.Trim()), "أكمل البيانات المطلوبة ثم أعد الإرسال.", "SUPPORT-VALIDATION", False, False)
+            Return Failure(SupportSubmissionFailureKind.Validation, If(String.IsNullOrWhiteSpace(errorMessage), "بيانات طلب الدعم غير مكتملة.", errorMessage.Trim()), "أكمل البيانات المطلوبة ثم أعد الإرسال.", "SUPPORT-VALIDATION", False, False)
         End If
         Return Unexpected(operationName)
     End Function

@@ -46,7 +46,7 @@ Public NotInheritable Class ZaldaTorPendingAttachmentViewModel
                                size_bytes.ToString() & " بايت",
                                (size_bytes / 1024.0R).ToString("0.0") & " ك.ب"),
             .CanPreview = can_preview,
-            .IsVoice = attachment.Kind = SupportAttachmentKind.VoiceFile
+            .IsVoice = attachment.Kind = SupportAttachmentKind.VoiceMessage
         }
     End Function
 

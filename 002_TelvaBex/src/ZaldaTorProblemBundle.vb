@@ -90,7 +90,7 @@ Public NotInheritable Class ZaldaTorProblemBundle
             ' hashed and written.
             Dim content = If(item.Value Is Nothing, New Byte() {}, DirectCast(item.Value.Clone(), Byte()))
             Dim kind = If(String.Equals(IO.Path.GetExtension(name), ".wav", StringComparison.OrdinalIgnoreCase),
-                SupportAttachmentKind.VoiceRecording, SupportAttachmentKind.Generic)
+                SupportAttachmentKind.VoiceMessage, SupportAttachmentKind.Other)
             Dim attachmentValidation = SupportAttachmentPolicy.Validate(
                 New SupportAttachmentInput() With {
                     .FileName = name, .Content = content, .Kind = kind}, 0, 0L)
