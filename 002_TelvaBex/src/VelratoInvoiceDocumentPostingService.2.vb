@@ -145,7 +145,7 @@ Public Partial NotInheritable Class SilaInvoiceDocumentPostingService
                 Dim stored As VelratoInvoiceExpenseLine =
                     storedExpenses.SingleOrDefault(
                         Function(item As VelratoInvoiceExpenseLine) _
-                            item.ExpenseLineID = proposed.ExpenseLineID)
+                            item.ExpenseID = proposed.ExpenseID)
                 ' A null note equals an empty one, and two missing TemplateExpenseID values match.
                 If stored Is Nothing OrElse
                     stored.TreeID <> proposed.TreeID OrElse
