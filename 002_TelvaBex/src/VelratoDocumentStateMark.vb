@@ -347,7 +347,7 @@ Public NotInheritable Class VelratoDocumentStateMark
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
             Dim g = e.Graphics
             g.SmoothingMode = SmoothingMode.AntiAlias
-            g.TextRenderingHint = Drawing.Text.TextRenderingHint.ClearTypeGridFit
+            g.TextRenderingHint = System.Drawing.Text.TextRenderingHint.ClearTypeGridFit
 
             ' The control uses a transparent BackColor, so the parent colour is painted first to
             ' clear the area outside the pill.
