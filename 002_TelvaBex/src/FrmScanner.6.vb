@@ -28,7 +28,7 @@ Partial Public Class FrmScanner
             defaultNode.Tag = ""
             defaultNode.SelectImageIndex = 0
             Dim names = groupNames.Union(entries.Select(Function(x) VelratoArchiveGroups.Normalize(x.FileGroup)).Where(Function(x) x.Length > 0)).ToList()
-            For Each name In names
+            For Each name As String In names
                 AppendGroupNode(name, names, New HashSet(Of String)())
             Next
             ' Entries with an IDNumber of 0 come first, then newest SavedAt, then highest

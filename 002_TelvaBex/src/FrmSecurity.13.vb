@@ -75,7 +75,7 @@ Partial Public Class FrmSecurity
 
             ' Departments follow the application sort order. An application with no entries gets
             ' no department.
-            For Each parent In applicationRows
+            For Each parent As DataRow In applicationRows
                 Dim applicationKey = Convert.ToString(parent("ModuleKey"))
                 If PermissionWorkbenchEntries.Any(Function(entry) entry.ModuleKey = applicationKey) Then
                     AddWorkbenchDepartment(applicationKey, Convert.ToString(parent("BaseCaption")))

@@ -216,7 +216,7 @@ Partial Public Class FrmShiftAnalysis
             Dim line As New DataTable()
 
             If ActiveShiftIDs IsNot Nothing Then
-                For Each ShiftID In ActiveShiftIDs
+                For Each ShiftID As Long In ActiveShiftIDs
                     Dim shiftAccountRows As DataTable = SilaShiftService.GetShiftAccountCloseRows(ShiftID)
                     If shiftAccountRows Is Nothing Then Continue For
 

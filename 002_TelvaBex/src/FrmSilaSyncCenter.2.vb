@@ -138,7 +138,7 @@ Partial Public Class FrmSilaSyncCenter
         Dim selected As New List(Of Guid)
         ' Selected rows are captured as RequestIDs before rebinding, since handles from
         ' GetSelectedRows mean nothing against the new table.
-        For Each handle In AwaitingView.GetSelectedRows()
+        For Each handle As Integer In AwaitingView.GetSelectedRows()
             Dim id = RowId(AwaitingView.GetDataRow(handle))
             If id <> Guid.Empty Then selected.Add(id)
         Next
@@ -370,7 +370,7 @@ Partial Public Class FrmSilaSyncCenter
         ' لا يُفعّل اعتماد المختار إلا وفي الاختيار صفٌّ يقبل الاعتماد
         Dim hasApprovable = False
         If anyApprovable Then
-            For Each handle In AwaitingView.GetSelectedRows()
+            For Each handle As Integer In AwaitingView.GetSelectedRows()
                 If CanApproveOf(AwaitingView.GetDataRow(handle)) Then
                     hasApprovable = True
                     Exit For
@@ -451,7 +451,7 @@ Partial Public Class FrmSilaSyncCenter
         ' runs.
         If _batchRunning Then Return
         Dim rows As New List(Of DataRow)
-        For Each handle In AwaitingView.GetSelectedRows()
+        For Each handle As Integer In AwaitingView.GetSelectedRows()
             Dim row = AwaitingView.GetDataRow(handle)
             ' المُختار ما يقبل الاعتماد فحسب
             If CanApproveOf(row) Then rows.Add(row)

@@ -291,7 +291,7 @@ Public Class FrmSilaSyncRequestEditor
         grid.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Absolute, 120.0!))
         grid.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 50.0!))
         grid.RowCount = rows.Length
-        For Each height In rows
+        For Each height As Integer In rows
             grid.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Absolute, height))
         Next
     End Sub

@@ -338,14 +338,14 @@ Partial Class FrmStoreHealth
     End Sub
 
     Private Shared Sub CenterGrid(view As GridView)
-        For Each appearance In New AppearanceObject() {view.Appearance.HeaderPanel, view.Appearance.Row}
+        For Each appearance As AppearanceObject In New AppearanceObject() {view.Appearance.HeaderPanel, view.Appearance.Row}
             appearance.Options.UseTextOptions = True
             appearance.TextOptions.HAlignment = HorzAlignment.Center
             appearance.TextOptions.VAlignment = VertAlignment.Center
             appearance.TextOptions.WordWrap = WordWrap.Wrap
         Next
         For Each column As GridColumn In view.Columns
-            For Each appearance In New AppearanceObject() {column.AppearanceHeader, column.AppearanceCell}
+            For Each appearance As AppearanceObject In New AppearanceObject() {column.AppearanceHeader, column.AppearanceCell}
                 appearance.Options.UseTextOptions = True
                 appearance.TextOptions.HAlignment = HorzAlignment.Center
                 appearance.TextOptions.VAlignment = VertAlignment.Center

@@ -320,7 +320,7 @@ Public Class FrmUserGuide
     ''' <summary>The first bar the current user is allowed to open, for the open button.</summary>
     Private Function OpenableBar(topic As VelratoGuideTopic) As String
         If topic Is Nothing Then Return String.Empty
-        For Each name In topic.BarNames()
+        For Each name As String In topic.BarNames()
             ' A failing permission check counts as not allowed, and the next bar is tried.
             Try
                 If VelratoPermissionEvaluator.CanExecuteLegacyField(name, False) Then Return name

@@ -125,7 +125,7 @@ Partial Class FrmWhatsAppCenter
         table.Dock = DockStyle.Fill
         table.Name = name
         table.RowCount = heights.Length
-        For Each height In heights
+        For Each height As Single In heights
             table.RowStyles.Add(If(height < 0,
                 New RowStyle(SizeType.Percent, 100.0!),
                 New RowStyle(SizeType.Absolute, height)))
@@ -285,7 +285,7 @@ Partial Class FrmWhatsAppCenter
         table.Margin = New Padding(0)
         table.Name = name
         table.RowCount = heights.Length
-        For Each height In heights
+        For Each height As Single In heights
             table.RowStyles.Add(If(height < 0,
                 New RowStyle(SizeType.Percent, 100.0!),
                 New RowStyle(SizeType.Absolute, height)))

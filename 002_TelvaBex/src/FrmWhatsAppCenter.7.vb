@@ -16,7 +16,7 @@ Partial Class FrmWhatsAppCenter
         table.Margin = New Padding(0)
         table.Name = name
         table.RowCount = heights.Length
-        For Each height In heights
+        For Each height As Single In heights
             ' A negative height marks a fill row that takes the leftover height. For example, {36,
             ' 36, -1} gives two 36 px rows and one row that stretches.
             If height < 0 Then

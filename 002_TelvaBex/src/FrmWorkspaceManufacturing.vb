@@ -449,7 +449,7 @@ Partial Public Class FrmWorkspaceManufacturing
 
     Private Shared Function IsFixedManufacturingCommand(ByVal commandName As String) As Boolean
         If String.IsNullOrWhiteSpace(commandName) Then Return False
-        For Each name In ManufacturingFixedCommandNames
+        For Each name As String In ManufacturingFixedCommandNames
             If String.Equals(name, commandName, StringComparison.OrdinalIgnoreCase) Then Return True
         Next
         Return False

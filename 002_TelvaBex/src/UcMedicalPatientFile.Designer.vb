@@ -162,7 +162,7 @@ Partial Class UcMedicalPatientFile
         Me.FileView.OptionsSelection.EnableAppearanceFocusedCell = False
         Me.FileView.FocusRectStyle = DevExpress.XtraGrid.Views.Grid.DrawFocusRectStyle.RowFocus
         Me.FileView.RowHeight = 30
-        For Each appearance In New DevExpress.Utils.AppearanceObject() {Me.FileView.Appearance.HeaderPanel, Me.FileView.Appearance.Row}
+        For Each appearance As DevExpress.Utils.AppearanceObject In New DevExpress.Utils.AppearanceObject() {Me.FileView.Appearance.HeaderPanel, Me.FileView.Appearance.Row}
             appearance.Options.UseTextOptions = True
             appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
             appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center

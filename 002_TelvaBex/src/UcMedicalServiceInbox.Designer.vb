@@ -145,7 +145,7 @@ Partial Class UcMedicalServiceInbox
         Me.InboxView.OptionsSelection.EnableAppearanceFocusedCell = False
         Me.InboxView.FocusRectStyle = DevExpress.XtraGrid.Views.Grid.DrawFocusRectStyle.CellFocus
         Me.InboxView.RowHeight = 32
-        For Each appearance In New DevExpress.Utils.AppearanceObject() {Me.InboxView.Appearance.HeaderPanel, Me.InboxView.Appearance.Row}
+        For Each appearance As DevExpress.Utils.AppearanceObject In New DevExpress.Utils.AppearanceObject() {Me.InboxView.Appearance.HeaderPanel, Me.InboxView.Appearance.Row}
             appearance.Options.UseTextOptions = True
             appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
             appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
