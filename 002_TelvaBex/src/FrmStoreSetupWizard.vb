@@ -441,7 +441,7 @@ Public Partial Class FrmStoreSetupWizard
         ' Row 2 holds MatchedCheck. It collapses to zero height for a new store, and the group
         ' height is recomputed from the same row heights.
         ItemsGrid.RowStyles(2).Height = If(matching, CSng(34), CSng(0))
-        ItemsGroup.Height = SilaStoreChrome.GroupHeight(64, 34, If(matching, 34, 0), 52)
+        ItemsGroup.Height = SilaStoreChrome.GroupHeight({64, 34, If(matching, 34, 0), 52})
         Dim count = repo.Read("SELECT COUNT(*) FROM velrato_store.Product WHERE Published=1").Rows(0)(0)
         PublishedLabel.Text = Convert.ToString(count) & " صنف منشور في سيلا الآن" &
             If(matching, "", "، ويظهر في المتجر الجديد بعد المزامنة الأولى.")

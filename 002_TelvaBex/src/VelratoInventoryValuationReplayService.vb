@@ -54,7 +54,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
             ' The permission identity is hashed first, so a token captured under one identity
             ' never validates under another.
             HashText(sha, TelvaBex.VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity() & Environment.NewLine)
-            Using cmd = Command(con, tx, ReadLedgerSql(con, tx, invoice, sheet), "@invoice", invoice, "@sheet", sheet), reader = cmd.ExecuteReader()
+            Using cmd = Command(con, tx, ReadLedgerSql(con, tx, invoice, sheet), New Object() {"@invoice", invoice, "@sheet", sheet}), reader = cmd.ExecuteReader()
                 Dim fatoraOrdinal = reader.GetOrdinal("FatoraID")
                 Dim sheetOrdinal = reader.GetOrdinal("SheetID")
                 While reader.Read()
@@ -83,7 +83,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
                 ' A table with no scoped rule is left out of the hash.
                 If sql Is Nothing Then Continue For
                 Dim rows As New List(Of String)
-                Using cmd = Command(con, tx, sql), reader = cmd.ExecuteReader()
+                Using cmd = Command(con, tx, sql, New Object() {}), reader = cmd.ExecuteReader()
                     While reader.Read()
                         Dim line As New Text.StringBuilder
                         For i = 0 To reader.FieldCount - 1
@@ -111,7 +111,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
             ' without sorting.
             Dim finalSql = "SELECT q.*,n.QaidDon,n.DocumentDate FROM dbo.TblQaid q JOIN dbo.TblQaidNo n ON n.QaidID=q.QaidID" &
                 If(scoped, " WHERE " & SnapshotDocumentExists("q.DocumentID", "q.DocumentType"), "") & " ORDER BY q.IDNumber"
-            Using cmd = Command(con, tx, finalSql), reader = cmd.ExecuteReader()
+            Using cmd = Command(con, tx, finalSql, New Object() {}), reader = cmd.ExecuteReader()
                 While reader.Read()
                     For i = 0 To reader.FieldCount - 1
                         HashCanonicalValue(sha, If(reader.IsDBNull(i), "<NULL>", Convert.ToString(reader.GetValue(i), Globalization.CultureInfo.InvariantCulture)))

@@ -186,7 +186,7 @@ Public NotInheritable Class VelratoOfflineShell
         If _host Is Nothing OrElse _host.SetWaiting Is Nothing Then Return
         ' SetWaiting exceptions are swallowed so they do not reach the StatusChanged raiser.
         Try
-            _host.SetWaiting(status.Waiting)
+            _host.SetWaiting.Invoke(status.Waiting)
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
         End Try
     End Sub
@@ -281,10 +281,10 @@ Public NotInheritable Class VelratoOfflineShell
             .Ask = Function() VelratoOfflineDialogs.AskContinueOffline(If(_host Is Nothing, Nothing, _host.Owner)),
             .OpenDesk = Sub(automatic As Boolean) OpenDeskForCurrentUser(),
             .SetButtonVisible = Sub(visible As Boolean)
-                                    If _host IsNot Nothing AndAlso _host.SetWorkButton IsNot Nothing Then _host.SetWorkButton(visible)
+                                    If _host IsNot Nothing AndAlso _host.SetWorkButton IsNot Nothing Then _host.SetWorkButton.Invoke(visible)
                                 End Sub,
             .ShowReconnectNotice = Sub()
-                                       If _host IsNot Nothing AndAlso _host.ShowNotice IsNot Nothing Then _host.ShowNotice("عاد الاتصال بالخادم. تُرسل مستنداتك الآن.")
+                                       If _host IsNot Nothing AndAlso _host.ShowNotice IsNot Nothing Then _host.ShowNotice.Invoke("عاد الاتصال بالخادم. تُرسل مستنداتك الآن.")
                                    End Sub,
             .StartCycle = Sub() EnsureAutoSync().TriggerAsync("reconnect", False, Nothing)}
     End Function

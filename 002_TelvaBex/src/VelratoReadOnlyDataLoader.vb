@@ -504,7 +504,7 @@ Public Module VelratoReadOnlyDataLoader
             ' check before it runs in one round trip.
             Dim batchSql = DirectCast(sqlQueries.Clone(), String())
             Try
-                For Each safeSql In batchSql
+                For Each safeSql As String In batchSql
                     If String.IsNullOrWhiteSpace(safeSql) Then
                         Throw New ArgumentException("A batched read requires a SELECT per result.", NameOf(sqlQueries))
                     End If

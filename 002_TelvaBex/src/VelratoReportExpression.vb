@@ -44,8 +44,8 @@ Public MustInherit Class VelratoReportExpression
         Dim literal As Decimal? = Nothing
         Dim literalToken = obj("value")
         ' Preserve numeric metric literals as decimals; other value shapes must not enter arithmetic.
-        If literalToken IsNot Nothing AndAlso literalToken.Type = Newtonsoft.Json.Linq.JTokenType.Float Then literal = literalToken.Value(Of Decimal)()
-        If literalToken IsNot Nothing AndAlso literalToken.Type = Newtonsoft.Json.Linq.JTokenType.Integer Then literal = literalToken.Value(Of Decimal)()
+        If literalToken IsNot Nothing AndAlso literalToken.Type = Newtonsoft.Json.Linq.JTokenType.Float Then literal = Newtonsoft.Json.Linq.Extensions.Value(Of Decimal)(literalToken)
+        If literalToken IsNot Nothing AndAlso literalToken.Type = Newtonsoft.Json.Linq.JTokenType.Integer Then literal = Newtonsoft.Json.Linq.Extensions.Value(Of Decimal)(literalToken)
 
         ' Exactly one of op, field or numeric value is allowed. Example: {"value":"5"} counts
         ' zero and {"field":"A","value":2} counts two, so both are rejected.
