@@ -118,7 +118,7 @@ Public Module FendaTraedAssetUiSupport
         If edit Is Nothing Then Return
         ' The first item that matches case-insensitively wins. Combo items are matched on Value
         ' and other items on their string form.
-        For Each obj In edit.Properties.Items
+        For Each obj As Object In edit.Properties.Items
             Dim item = TryCast(obj, FendaTraedAssetComboItem)
             If item IsNot Nothing AndAlso String.Equals(item.Value, value, StringComparison.OrdinalIgnoreCase) Then
                 edit.SelectedItem = obj

@@ -201,7 +201,7 @@ ORDER BY ISNULL(OpenDate,'1900-01-01') DESC, ISNULL(OpenTime,'00:00:00') DESC, S
                 ' before, SelectedShiftID is checked instead.
                 Dim shouldCheck = (Not previousAllScope AndAlso previousSelected.Contains(shiftIDValue)) OrElse
                                   (previousSelected.Count = 0 AndAlso Not previousAllScope AndAlso shiftIDValue = SelectedShiftID)
-                Dim checkState = If(shouldCheck, CheckState.Checked, CheckState.Unchecked)
+                Dim checkState = If(shouldCheck, System.Windows.Forms.CheckState.Checked, System.Windows.Forms.CheckState.Unchecked)
                 If checkState = CheckState.Checked Then hasPreviousInRange = True
                 ShiftSelector.Properties.Items.Add(New DevExpress.XtraEditors.Controls.CheckedListBoxItem(CType(shiftIDValue, Object), text, checkState, True))
             Next

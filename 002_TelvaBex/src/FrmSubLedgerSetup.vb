@@ -157,7 +157,7 @@ Public Class FrmSubLedgerSetup
         Try
             Dim registered = ControlIds()
             Dim count = SilaSubLedgerControlService.HarvestCandidates(ConnectionString).
-                Count(Function(c) Not registered.Contains(c.TreeID))
+                AsEnumerable().Count(Function(c) Not registered.Contains(c.TreeID))
             Return If(count = 0, "", " دفاتر المستندات تشير إلى " & count & " حساب غير مسجل حسابًا إجماليًا؛ اضغط «اقتراح الحسابات» وراجعها.")
         Catch
             Return ""

@@ -28,8 +28,8 @@ Partial Public Class FrmTreeHaraka
     ''' <summary>
     ''' Ordinal comparison matches keys case-sensitively, with no culture rules.
     ''' </summary>
-    Private ReadOnly _fatoraDetailKeys As HashSet(Of String) = New HashSet(Of String)(StringComparer.Ordinal)
-    Private ReadOnly _loadedFatoraDetailKeys As HashSet(Of String) = New HashSet(Of String)(StringComparer.Ordinal)
+    Private _fatoraDetailKeys As HashSet(Of String) = New HashSet(Of String)(StringComparer.Ordinal)
+    Private _loadedFatoraDetailKeys As HashSet(Of String) = New HashSet(Of String)(StringComparer.Ordinal)
     ''' <summary>
     ''' With no As clause these fields are Object holding boxed Doubles, because type inference does
     ''' not apply to fields.

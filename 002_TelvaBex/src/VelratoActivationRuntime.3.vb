@@ -133,7 +133,7 @@ Partial Public Module SilaActivationRuntime
     End Function
 
     Private Function DiagnosticHash(value As String) As String
-        Using sha256 = SHA256.Create()
+        Using sha256 = System.Security.Cryptography.SHA256.Create()
             ' A null value is hashed as an empty string. The 32-byte digest becomes 64 hex
             ' characters, and only the first 8 (4 bytes) are kept.
             Return BitConverter.ToString(sha256.ComputeHash(Encoding.UTF8.GetBytes(If(value, "")))).Replace("-", "").Substring(0, 8)

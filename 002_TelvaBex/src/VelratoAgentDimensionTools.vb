@@ -465,7 +465,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
             ' Columns absent from the source are added as String and filled with DBNull.
             out.Columns.Add(columnName, If(table.Columns.Contains(columnName), table.Columns(columnName).DataType, GetType(String)))
         Next
-        Dim canReadCost = CanReadCost(ctx)
+        Dim canReadCost = VelratoAgentDimensionTools.CanReadCost(ctx)
         ' A restricted user with no BranchID column would see unscoped projects, so the list fails
         ' instead.
         If allowed IsNot Nothing AndAlso Not table.Columns.Contains("BranchID") Then

@@ -123,7 +123,7 @@ Public NotInheritable Class VelratoInvoiceApprovalLedger
 
     Public Shared Function PendingCount(connectionString As String) As Integer
         SyncLock Gate
-            Return Entries.Count(
+            Return Entries.AsEnumerable().Count(
                 Function(e) e.State = SilaInvoiceApprovalState.Pending AndAlso
                             SameCompany(e, connectionString))
         End SyncLock

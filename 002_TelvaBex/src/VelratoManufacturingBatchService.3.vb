@@ -43,7 +43,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
         ' less.
         Dim contributionIds = contributionList.Where(Function(part) part.ContributionID > 0).
             Select(Function(part) part.ContributionID).Distinct().Count()
-        If contributionIds <> contributionList.Count(Function(part) part.ContributionID > 0) Then
+        If contributionIds <> contributionList.AsEnumerable().Count(Function(part) part.ContributionID > 0) Then
             Throw New InvalidOperationException("هوية مصدر خامة مكررة في المذكرة.")
         End If
         For Each sourceKmia In drawnSourceKmia

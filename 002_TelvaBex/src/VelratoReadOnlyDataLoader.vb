@@ -105,7 +105,7 @@ Public Module VelratoReadOnlyDataLoader
         ' The cap is applied before the read-only check; both checks see the same first word.
         Dim sqlQueries = queries.Select(Function(sql) CapInvoiceDisplayGrant(sql)).ToArray()
         If sqlQueries.Length = 0 Then Throw New ArgumentException("Read statements required.", NameOf(queries))
-        For Each sql In sqlQueries
+        For Each sql As String In sqlQueries
             EnsureReadOnlySql(sql)
         Next
         ' Each run of the delegate opens its own connection and transaction, so a repeated run
@@ -256,7 +256,7 @@ Public Module VelratoReadOnlyDataLoader
         If queries Is Nothing Then Throw New ArgumentNullException(NameOf(queries))
         Dim sqlQueries = queries.ToArray()
         If sqlQueries.Length = 0 Then Throw New ArgumentException("Read statements required.", NameOf(queries))
-        For Each sql In sqlQueries
+        For Each sql As String In sqlQueries
             EnsureReadOnlySql(sql)
         Next
         ' Parameters are cloned once when the call is made and again for each command. A
@@ -729,7 +729,7 @@ Public Module VelratoReadOnlyDataLoader
         End If
 
         Dim classifiedSql = DirectCast(sqlQueries.Clone(), String())
-        For Each sql In classifiedSql
+        For Each sql As String In classifiedSql
             EnsureReadOnlySql(sql)
         Next
         Dim sourceConnection = GetConnectionString()

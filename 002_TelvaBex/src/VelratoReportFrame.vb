@@ -396,7 +396,7 @@ Public NotInheritable Class VelratoReportFrame
             Tuple.Create(company.AddressLatin, 8.5F, False, GreyText))
 
         If logoWidth > 0 Then
-            Dim dxImage = DXImage.FromStream(New MemoryStream(company.LogoBytes))
+            Dim dxImage = DevExpress.Drawing.DXImage.FromStream(New MemoryStream(company.LogoBytes))
             Dim placed = Place(g, rtl, New RectangleF(logoX, top, logoWidth, logoHeight))
             Dim brick = g.DrawImage(dxImage, placed)
             brick.SizeMode = ImageSizeMode.ZoomImage

@@ -94,7 +94,7 @@ Public NotInheritable Class VelratoSqlPipeline
 
         Dim allowed As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         If allowedObjects IsNot Nothing Then
-            For Each obj In allowedObjects
+            For Each obj As String In allowedObjects
                 Dim normalizedObj As String = NormalizeSqlObjectName(obj)
                 If normalizedObj <> "" Then allowed.Add(normalizedObj)
             Next
