@@ -995,12 +995,12 @@ Public Class frmActivate
             Select Case SilaActivationSupportPolicy.Resolve(SystemTypeName, VelratoName, PelvatixName)
                 Case SilaActivationSupportRoute.CentralSupport
                     If CloudEntry Then
-                        ZaldaTorRuntime.Open(Me, ZaldaTorEntryPoint.Login, Nothing, Nothing, Nothing)
+                        ZaldaTorRuntime.Open(Me, ZaldaTorEntryPoint.Login)
                         Exit Select
                     End If
                     ' The result is not used; support opens whether or not the identity was found.
                     TryPrepareActivationSupportIdentity()
-                    ZaldaTorRuntime.Open(Me, ZaldaTorEntryPoint.Login, Nothing, Nothing, Nothing)
+                    ZaldaTorRuntime.Open(Me, ZaldaTorEntryPoint.Login)
                 Case SilaActivationSupportRoute.RustDesk
                     If Not OpenActivationRustDesk() Then
                         DevExpress.XtraEditors.XtraMessageBox.Show(Me, "تعذر فتح RustDesk المعتمد. ثبّت حزمة البرنامج الكاملة ثم أعد المحاولة.",
