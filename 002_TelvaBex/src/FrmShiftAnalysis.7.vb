@@ -339,7 +339,7 @@ ORDER BY ISNULL(NULLIF(LTRIM(RTRIM(a.ItemName)),N''), ISNULL(i.ItemName,N'صنف
         Try
             info.Grid.DataSource = data
             info.View.PopulateColumns()
-            ApplySilaGridStyle(info.View)
+            ApplyVelratoGridStyle(info.View)
             FormatGridColumns(info.View, info.Kind)
             ProtectGridColumns(info.View)
             ' This runs after ProtectGridColumns, so the captions set per kind override the

@@ -166,7 +166,7 @@ Partial Public Class FrmSickFatora
         End If
         ' The picker starts from the patient name when one is entered, and from the file number
         ' otherwise.
-        Dim PickedSickNo As Long = Hospital.HospitalPatientPickerUi.Pick(Me, If(SickName.Text.Trim <> "", SickName.Text.Trim, SickNo.Text.Trim), True)
+        Dim PickedSickNo As Long = HospitalPatientPickerUi.Pick(Me, If(SickName.Text.Trim <> "", SickName.Text.Trim, SickNo.Text.Trim), True)
         If PickedSickNo <> 0 Then
             SickNo.Text = PickedSickNo
             SickNo_KeyDown(Nothing, Nothing)
