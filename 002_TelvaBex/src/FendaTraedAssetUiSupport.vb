@@ -118,7 +118,7 @@ Public Module FendaTraedAssetUiSupport
         If edit Is Nothing Then Return
         ' The first item that matches case-insensitively wins. Combo items are matched on Value
         ' and other items on their string form.
-        For Each obj In edit.Properties.Items
+        For Each obj As Object In edit.Properties.Items
             Dim item = TryCast(obj, FendaTraedAssetComboItem)
             If item IsNot Nothing AndAlso String.Equals(item.Value, value, StringComparison.OrdinalIgnoreCase) Then
                 edit.SelectedItem = obj
@@ -640,7 +640,7 @@ Public Module FendaTraedAssetUiSupport
             End Using
         Catch ex As Exception
             If selectionStillCurrent() Then
-                FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر اختيار الصنف. لم يتم تغيير الاختيار السابق.", ex, "FendaTraedAssetUiSupport.SelectItemInto", Nothing, "تعذر اختيار الصنف. لم يتم تغيير الاختيار السابق." & vbCrLf & ex.Message, MessageBoxIcon.Error, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر اختيار الصنف. لم يتم تغيير الاختيار السابق.", ex, "FendaTraedAssetUiSupport.SelectItemInto", Nothing, "تعذر اختيار الصنف. لم يتم تغيير الاختيار السابق." & vbCrLf & ex.Message, MessageBoxIcon.Error, "")
             End If
         End Try
     End Sub

@@ -139,7 +139,7 @@ Partial Public Class FrmQaidMaly
                 ' publication is reported as KNOWN_COMMIT_RELOAD, not as a failed save, and the
                 ' flag stays set on the form.
                 _qaidKnownSaveNeedsReload = True
-                SilaQaidWorkflowDiagnostics.Write(
+                VelratoQaidWorkflowDiagnostics.Write(
                     "LEGACY_INSERT_PUBLICATION",
                     OBJ.ToDec(QaidID.Text, Nothing),
                     "KNOWN_COMMIT_RELOAD")
@@ -184,7 +184,7 @@ Partial Public Class FrmQaidMaly
                 ERR = OBJ.SqlCommand("UPDATE TblGarmetraAmal SET GarmetraAmalState=1 WHERE GarmetraAmalID=" &
                         OBJ.ToDec(GarmetraAmalID.Text, Nothing) & " AND DocumentType=7777", False)
                 If ERR <> "" Then
-                    FrmSilaErrorDetails.ShowFailure(
+                    FrmVelratoErrorDetails.ShowFailure(
                         "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
                         New InvalidOperationException(ERR),
                         "FrmQaidMaly.SaveTblQaid",
@@ -213,7 +213,7 @@ Partial Public Class FrmQaidMaly
                 ' this failure check happens.
                 If ERR <> "" OrElse OBJ.ToDec(QaidID.Text, Nothing) = 0 Then
 
-                    FrmSilaErrorDetails.ShowFailure(
+                    FrmVelratoErrorDetails.ShowFailure(
                         "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
                         New InvalidOperationException(ERR),
                         "FrmQaidMaly.SaveTblQaid",
@@ -237,7 +237,7 @@ Partial Public Class FrmQaidMaly
                 ' never written without a number.
                 ERR = UpdateTblQaidNoByForm("")
                 If ERR.Trim <> "" Then
-                    FrmSilaErrorDetails.ShowFailure(
+                    FrmVelratoErrorDetails.ShowFailure(
                         "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
                         New InvalidOperationException(ERR),
                         "FrmQaidMaly.SaveTblQaid",
@@ -279,7 +279,7 @@ Partial Public Class FrmQaidMaly
             ' The header, and the work-order state if one was set, are already written when this
             ' insert fails.
             If ERR <> "" Then
-                FrmSilaErrorDetails.ShowFailure(
+                FrmVelratoErrorDetails.ShowFailure(
                     "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
                     New InvalidOperationException(ERR),
                     "FrmQaidMaly.SaveTblQaid",
@@ -361,7 +361,7 @@ Partial Public Class FrmQaidMaly
             deleteFeedback = "LINE_DELETE_SERVICE_FAILED"
         End Try
         If Not deleteAccepted Then
-            SilaQaidWorkflowDiagnostics.Write("LINE_DELETE_FAILED", OBJ.ToDec(QaidID.Text, Nothing), deleteFeedback)
+            VelratoQaidWorkflowDiagnostics.Write("LINE_DELETE_FAILED", OBJ.ToDec(QaidID.Text, Nothing), deleteFeedback)
             ' An unknown outcome asks for a reload, because the line may already be gone. Every
             ' other failure points at edit rights and voucher state.
             XtraMessageBox.Show(If(

@@ -128,7 +128,7 @@ Partial Public Class FrmQaidMaly
         Catch
             ' QaidID.Text is set before the load, so a failed load logs the ID being opened rather
             ' than the one shown before. The exception is logged and not rethrown.
-            SilaQaidWorkflowDiagnostics.Write("NAV_PREV_FAILED", OBJ.ToDec(QaidID.Text), "NAVIGATION_EXCEPTION")
+            VelratoQaidWorkflowDiagnostics.Write("NAV_PREV_FAILED", OBJ.ToDec(QaidID.Text), "NAVIGATION_EXCEPTION")
         Finally
             BtnPrev.Enabled = True
         End Try
@@ -159,7 +159,7 @@ Partial Public Class FrmQaidMaly
             QaidID_KeyDown(Nothing, Nothing, False)
             BtnNext.Enabled = True
         Catch
-            SilaQaidWorkflowDiagnostics.Write("NAV_NEXT_FAILED", OBJ.ToDec(QaidID.Text), "NAVIGATION_EXCEPTION")
+            VelratoQaidWorkflowDiagnostics.Write("NAV_NEXT_FAILED", OBJ.ToDec(QaidID.Text), "NAVIGATION_EXCEPTION")
         Finally
             BtnNext.Enabled = True
         End Try
@@ -301,7 +301,7 @@ Partial Public Class FrmQaidMaly
         ' An empty ERR means success. Any other text is the failure detail and stops before the
         ' success message.
         If Not ERR.Trim = "" Then
-            FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmQaidMaly.BtnClearTalabyaNo_Click", Me, ERR, "")
+            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmQaidMaly.BtnClearTalabyaNo_Click", Me, ERR, "")
             Exit Sub
         End If
         XtraMessageBox.Show("تم تصفير أرقام الطلبيـــات بنجـاح", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Information)

@@ -46,7 +46,7 @@ Partial Public Class FrmQaidMaly
             ' what was stored. Other errors leave the proposal open to retry.
             If result.ErrorCode = "COMMIT_OUTCOME_UNKNOWN" Then _qaidRevaluationUnknown = True
             QaidRecordNativeSaveFailure(result.ErrorCode)
-            FrmSilaErrorDetails.ShowFailure(If(_qaidRevaluationUnknown, "نتيجة حفظ المسودة غير مؤكدة؛ لا تكررها قبل التحقق.", "لم تُحفظ مسودة التسوية. بقي مقترح الطرفين دون اعتماد."),
+            FrmVelratoErrorDetails.ShowFailure(If(_qaidRevaluationUnknown, "نتيجة حفظ المسودة غير مؤكدة؛ لا تكررها قبل التحقق.", "لم تُحفظ مسودة التسوية. بقي مقترح الطرفين دون اعتماد."),
                                             New InvalidOperationException(result.ErrorCode),
                                             "FrmQaidMaly.Workflow.QaidCompleteSingleSettlementProposal", Me, result.ErrorCode, "")
             Return False
@@ -210,7 +210,7 @@ Partial Public Class FrmQaidMaly
             QaidApplyLoadedDocumentAccessState()
             FillGrid(-1, False)
         Catch ex As Exception
-            SilaQaidWorkflowDiagnostics.Write("REVALUATION_PUBLICATION", result.QaidID, ex.GetType().Name)
+            VelratoQaidWorkflowDiagnostics.Write("REVALUATION_PUBLICATION", result.QaidID, ex.GetType().Name)
             XtraMessageBox.Show("التسوية محفوظة برقم " & result.QaidMalyID.ToString & ". أعد فتحها من زر القيود الآلية دون إنشاء أخرى.", "رسالة")
         End Try
     End Sub

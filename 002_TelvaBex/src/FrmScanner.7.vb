@@ -373,14 +373,14 @@ Partial Public Class FrmScanner
         If DocumentImage IsNot Nothing Then ClearPreview()
         If staging IsNot Nothing Then staging.Dispose()
         If typeIcons IsNot Nothing Then
-            For Each icon In typeIcons.Values
+            For Each icon As Image In typeIcons.Values
                 icon.Dispose()
             Next
         End If
     End Sub
 
     Private Sub ShowError(ex As Exception)
-        FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmScanner.ShowError", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+        FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmScanner.ShowError", Me, ex.Message, MessageBoxIcon.Exclamation, "")
     End Sub
 
     Private Sub RecordAudioClicked(sender As Object, e As EventArgs) Handles BtnRecordAudio.Click

@@ -75,7 +75,7 @@ Partial Public Class FrmSecurity
 
             ' Departments follow the application sort order. An application with no entries gets
             ' no department.
-            For Each parent In applicationRows
+            For Each parent As DataRow In applicationRows
                 Dim applicationKey = Convert.ToString(parent("ModuleKey"))
                 If PermissionWorkbenchEntries.Any(Function(entry) entry.ModuleKey = applicationKey) Then
                     AddWorkbenchDepartment(applicationKey, Convert.ToString(parent("BaseCaption")))
@@ -124,7 +124,7 @@ Partial Public Class FrmSecurity
         If applicationRow IsNot Nothing Then
             department.ApplicationRowID = CInt(applicationRow("ID"))
         End If
-        Dim layout = PermissionWorkbenchLayout.FirstOrDefault(Function(item) item.ModuleKey = key)
+        Dim layout = PermissionWorkbenchLayout.FirstOrDefault(Function(item) item.Key = key)
         Dim sourcePages As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         If layout IsNot Nothing Then
             sourcePages.Add(layout.SourcePageName)

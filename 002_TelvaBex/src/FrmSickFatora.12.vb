@@ -74,7 +74,7 @@ Partial Public Class FrmSickFatora
             Rpt.Parameters("name2").Value = OBJ.GetValue("SELECT SubTitel AS name2 FROM TblInfo", "name2")
             Rpt.Parameters("address").Value = OBJ.GetValue("SELECT Adress AS address FROM TblInfo", "address")
             Rpt.PicLogo.ImageUrl = Application.StartupPath + "\rsc\" + OBJ.GetValue("SELECT ImagePath AS image_path FROM TblInfo", "image_path")
-            SilaDocumentStateMark.ApplyToReport(Rpt, Me)
+            VelratoDocumentStateMark.ApplyToReport(Rpt, Me)
 
             ' The document is built before either path so that printing and the preview both use
             ' the finished pages.
@@ -92,7 +92,7 @@ Partial Public Class FrmSickFatora
                 My.Forms.FrmReport.ShowDialog()
             End If
         Catch ex As Exception
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, NameOf(FrmSickFatora) & "." & NameOf(BtnPrint_lab_result_MouseDown), Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, NameOf(FrmSickFatora) & "." & NameOf(BtnPrint_lab_result_MouseDown), Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 

@@ -25,7 +25,7 @@ Partial Public Class FrmSickFatora
             Catch ex As Exception
                 ' This catches both the load failure and the two checks above. Any of them aborts
                 ' the save before a field is validated.
-                FrmSilaErrorDetails.ShowFailureWithSeverity(VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات."), ex, "FrmSickFatora.SaveInvoiceCore", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+                FrmVelratoErrorDetails.ShowFailureWithSeverity(VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات."), ex, "FrmSickFatora.SaveInvoiceCore", Me, ex.Message, MessageBoxIcon.Exclamation, "")
                 Exit Sub
             End Try
         End If
@@ -204,7 +204,7 @@ Partial Public Class FrmSickFatora
                 End If
                 If Err = "" Then Err = MarkAdmissionRoomChargeHeader()
                 If Err <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
                     Exit Sub
                 End If
 
@@ -266,18 +266,18 @@ Partial Public Class FrmSickFatora
                         addFatoraRowParameters("DocNo") = GridView1.GetRowCellDisplayText(ind, colDocNo)
                         addFatoraRowParameters("UnitID") = UnitID
                         addFatoraRowParameters("UnitKmia") = UnitKmia
-                        addFatoraRowParameters("FatoraKmia") = OBJ.ToDec(SilaNumberDisplayHooks.LegacyCellText(GridView1, ind, G_kmia), vbNullString)
-                        addFatoraRowParameters("Kmia") = OBJ.ToDec(SilaNumberDisplayHooks.LegacyCellText(GridView1, ind, G_kmia), vbNullString)
+                        addFatoraRowParameters("FatoraKmia") = OBJ.ToDec(VelratoNumberDisplayHooks.LegacyCellText(GridView1, ind, G_kmia), vbNullString)
+                        addFatoraRowParameters("Kmia") = OBJ.ToDec(VelratoNumberDisplayHooks.LegacyCellText(GridView1, ind, G_kmia), vbNullString)
                         addFatoraRowParameters("KmiaShra") = 0
-                        addFatoraRowParameters("KmiaPay") = OBJ.ToDec(SilaNumberDisplayHooks.LegacyCellText(GridView1, ind, G_kmia), vbNullString)
+                        addFatoraRowParameters("KmiaPay") = OBJ.ToDec(VelratoNumberDisplayHooks.LegacyCellText(GridView1, ind, G_kmia), vbNullString)
                         addFatoraRowParameters("ItemCost") = 0
-                        addFatoraRowParameters("Sar") = OBJ.ToDec(SilaNumberDisplayHooks.LegacyCellText(GridView1, ind, G_ItemSar), vbNullString)
+                        addFatoraRowParameters("Sar") = OBJ.ToDec(VelratoNumberDisplayHooks.LegacyCellText(GridView1, ind, G_ItemSar), vbNullString)
                         addFatoraRowParameters("CurrID") = OBJ.ToDec(SysCurrID, vbNullString)
                         addFatoraRowParameters("CurrSarf") = 1
-                        addFatoraRowParameters("CurrSar") = OBJ.ToDec(SilaNumberDisplayHooks.LegacyCellText(GridView1, ind, G_ItemSar), vbNullString)
-                        addFatoraRowParameters("Sum") = OBJ.ToDec(SilaNumberDisplayHooks.LegacyCellText(GridView1, ind, G_sum), vbNullString)
-                        addFatoraRowParameters("Almadfo") = OBJ.ToDec(SilaNumberDisplayHooks.LegacyCellText(GridView1, ind, G_almadfo), vbNullString)
-                        addFatoraRowParameters("SumAlmadfo") = OBJ.ToDec(SilaNumberDisplayHooks.LegacyCellText(GridView1, ind, G_sum_almadfo), vbNullString)
+                        addFatoraRowParameters("CurrSar") = OBJ.ToDec(VelratoNumberDisplayHooks.LegacyCellText(GridView1, ind, G_ItemSar), vbNullString)
+                        addFatoraRowParameters("Sum") = OBJ.ToDec(VelratoNumberDisplayHooks.LegacyCellText(GridView1, ind, G_sum), vbNullString)
+                        addFatoraRowParameters("Almadfo") = OBJ.ToDec(VelratoNumberDisplayHooks.LegacyCellText(GridView1, ind, G_almadfo), vbNullString)
+                        addFatoraRowParameters("SumAlmadfo") = OBJ.ToDec(VelratoNumberDisplayHooks.LegacyCellText(GridView1, ind, G_sum_almadfo), vbNullString)
                         addFatoraRowParameters("StoreID") = StoreID
                         addFatoraRowParameters("HospitalInfo") = "fat_khedma"
                         addFatoraRowParameters("HideRow") = 0
@@ -296,7 +296,7 @@ Partial Public Class FrmSickFatora
                 ' Err here still holds the result of the DELETE at 181. A failing line insert
                 ' throws from inside the loop instead of setting Err.
                 If Err.Trim <> "" Then
-                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
                     Exit Sub
                 End If
 
@@ -307,7 +307,7 @@ Partial Public Class FrmSickFatora
                     Err = esalIdentity.ErrorMessage
 
                     If Err <> "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
                         Exit Sub
                     Else
                         esal_no.Text = esalIdentity.Identity
@@ -319,7 +319,7 @@ Partial Public Class FrmSickFatora
                     Dim qaidIdentity As VelratoIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblQaidNo", "QaidID", OBJ.ToDec(User, vbNullString), txtq_)
                     Err = qaidIdentity.ErrorMessage
                     If Err <> "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
                         Exit Sub
                     Else
                         QaidID.Text = qaidIdentity.Identity
@@ -509,7 +509,7 @@ Partial Public Class FrmSickFatora
                     End If
 
                     If Err.Trim <> "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
                         Exit Sub
                     End If
 
@@ -575,18 +575,18 @@ Partial Public Class FrmSickFatora
                             updateFatoraRowParameters("DocNo") = GridView1.GetRowCellDisplayText(ind, colDocNo)
                             updateFatoraRowParameters("UnitID") = UnitID
                             updateFatoraRowParameters("UnitKmia") = UnitKmia
-                            updateFatoraRowParameters("FatoraKmia") = OBJ.ToDec(SilaNumberDisplayHooks.LegacyCellText(GridView1, ind, G_kmia), vbNullString)
-                            updateFatoraRowParameters("Kmia") = OBJ.ToDec(SilaNumberDisplayHooks.LegacyCellText(GridView1, ind, G_kmia), vbNullString)
+                            updateFatoraRowParameters("FatoraKmia") = OBJ.ToDec(VelratoNumberDisplayHooks.LegacyCellText(GridView1, ind, G_kmia), vbNullString)
+                            updateFatoraRowParameters("Kmia") = OBJ.ToDec(VelratoNumberDisplayHooks.LegacyCellText(GridView1, ind, G_kmia), vbNullString)
                             updateFatoraRowParameters("KmiaShra") = 0
-                            updateFatoraRowParameters("KmiaPay") = OBJ.ToDec(SilaNumberDisplayHooks.LegacyCellText(GridView1, ind, G_kmia), vbNullString)
+                            updateFatoraRowParameters("KmiaPay") = OBJ.ToDec(VelratoNumberDisplayHooks.LegacyCellText(GridView1, ind, G_kmia), vbNullString)
                             updateFatoraRowParameters("ItemCost") = 0
-                            updateFatoraRowParameters("Sar") = OBJ.ToDec(SilaNumberDisplayHooks.LegacyCellText(GridView1, ind, G_ItemSar), vbNullString)
+                            updateFatoraRowParameters("Sar") = OBJ.ToDec(VelratoNumberDisplayHooks.LegacyCellText(GridView1, ind, G_ItemSar), vbNullString)
                             updateFatoraRowParameters("CurrID") = OBJ.ToDec(SysCurrID, vbNullString)
                             updateFatoraRowParameters("CurrSarf") = 1
-                            updateFatoraRowParameters("CurrSar") = OBJ.ToDec(SilaNumberDisplayHooks.LegacyCellText(GridView1, ind, G_ItemSar), vbNullString)
-                            updateFatoraRowParameters("Sum") = OBJ.ToDec(SilaNumberDisplayHooks.LegacyCellText(GridView1, ind, G_sum), vbNullString)
-                            updateFatoraRowParameters("Almadfo") = OBJ.ToDec(SilaNumberDisplayHooks.LegacyCellText(GridView1, ind, G_almadfo), vbNullString)
-                            updateFatoraRowParameters("SumAlmadfo") = OBJ.ToDec(SilaNumberDisplayHooks.LegacyCellText(GridView1, ind, G_sum_almadfo), vbNullString)
+                            updateFatoraRowParameters("CurrSar") = OBJ.ToDec(VelratoNumberDisplayHooks.LegacyCellText(GridView1, ind, G_ItemSar), vbNullString)
+                            updateFatoraRowParameters("Sum") = OBJ.ToDec(VelratoNumberDisplayHooks.LegacyCellText(GridView1, ind, G_sum), vbNullString)
+                            updateFatoraRowParameters("Almadfo") = OBJ.ToDec(VelratoNumberDisplayHooks.LegacyCellText(GridView1, ind, G_almadfo), vbNullString)
+                            updateFatoraRowParameters("SumAlmadfo") = OBJ.ToDec(VelratoNumberDisplayHooks.LegacyCellText(GridView1, ind, G_sum_almadfo), vbNullString)
                             updateFatoraRowParameters("StoreID") = StoreID
                             updateFatoraRowParameters("HospitalInfo") = "fat_khedma"
                             updateFatoraRowParameters("HideRow") = 0
@@ -600,7 +600,7 @@ Partial Public Class FrmSickFatora
                     Next
 
                     If Err.Trim <> "" Then
-                        FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
+                        FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
                         Exit Sub
                     End If
 
@@ -613,7 +613,7 @@ Partial Public Class FrmSickFatora
                             Err = esalIdentity.ErrorMessage
 
                             If Err <> "" Then
-                                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
+                                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
                                 Exit Sub
                             Else
                                 esal_no.Text = esalIdentity.Identity
@@ -624,7 +624,7 @@ Partial Public Class FrmSickFatora
                             Dim qaidIdentity As VelratoIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblQaidNo", "QaidID", OBJ.ToDec(User, vbNullString), txtq_)
                             Err = qaidIdentity.ErrorMessage
                             If Err <> "" Then
-                                FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
+                                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
                                 Exit Sub
                             Else
                                 QaidID.Text = qaidIdentity.Identity
@@ -645,7 +645,7 @@ Partial Public Class FrmSickFatora
                                 Dim qaidIdentity As VelratoIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblQaidNo", "QaidID", OBJ.ToDec(User, vbNullString), txtq_)
                                 Err = qaidIdentity.ErrorMessage
                                 If Err <> "" Then
-                                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
+                                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
                                     Exit Sub
                                 Else
                                     QaidID.Text = qaidIdentity.Identity
@@ -660,7 +660,7 @@ Partial Public Class FrmSickFatora
                                 Dim qaidIdentity As VelratoIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblQaidNo", "QaidID", OBJ.ToDec(User, vbNullString), txtq_)
                                 Err = qaidIdentity.ErrorMessage
                                 If Err <> "" Then
-                                    FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
+                                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
                                     Exit Sub
                                 Else
                                     QaidID.Text = qaidIdentity.Identity

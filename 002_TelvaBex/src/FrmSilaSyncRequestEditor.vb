@@ -204,7 +204,7 @@ Public Class FrmSilaSyncRequestEditor
         Dim owner As String = SilaWebSyncCenterService.TextOf(row, "UserName")
         Dim prompt As String = "سيُرسل «" & _details.KindLabel & "» طلبًا جديدًا باسم مستخدم الويب «" & owner & "» (بصلاحياته ودفاتره)، وتُسجَّل أنت منفّذًا في السجل." & vbCrLf &
                                "الطلب الأصلي يصير «ملغى (أُعيد)» ويبقى في السجل. متابعة؟"
-        If Not SilaOfflineDialogs.AskOne(Me, "تعديل وإعادة", prompt, "متابعة", "رجوع", True, SilaOfflineDialogs.DialogIcon.Question) Then Return
+        If Not VelratoOfflineDialogs.AskOne(Me, "تعديل وإعادة", prompt, "متابعة", "رجوع", True, VelratoOfflineDialogs.DialogIcon.Question) Then Return
 
         Try
             ' NewRequestID is set and the dialog closes with OK only on success. On any failure
@@ -220,7 +220,7 @@ Public Class FrmSilaSyncRequestEditor
             ' Unexpected failures also open the error details window. Access and state errors only
             ' update the status line.
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage("تعذر الإرسال: " & ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
-            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, NameOf(FrmSilaSyncRequestEditor) & ".SendButton_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, NameOf(FrmSilaSyncRequestEditor) & ".SendButton_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 
@@ -291,7 +291,7 @@ Public Class FrmSilaSyncRequestEditor
         grid.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Absolute, 120.0!))
         grid.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 50.0!))
         grid.RowCount = rows.Length
-        For Each height In rows
+        For Each height As Integer In rows
             grid.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Absolute, height))
         Next
     End Sub
