@@ -21,7 +21,7 @@ Partial Public Class FrmMain
             applicationCommandNames.Add(BarEsalHaraka.Name)
         End If
 
-        For Each command In moduleDefinition.Groups.
+        For Each command As VelratoWorkspaceCommandDefinition In moduleDefinition.Groups.
             Where(Function(group) group IsNot Nothing AndAlso group.Commands IsNot Nothing).
             SelectMany(Function(group) group.Commands).
             Where(Function(candidate) candidate IsNot Nothing)
@@ -55,7 +55,7 @@ Partial Public Class FrmMain
         ' The version joins session cache key, invalidation stamp and permission identity, e.g.
         ' "S1|7|u42"; a change in any part forces a new snapshot.
         Dim authorizationVersion = VelratoSessionContext.Current.CacheKey & "|" &
-            CStr(VelratoPermissionEvaluator.InvalidationStamp) & "|" &
+            CStr(SilaPermissionEvaluator.InvalidationStamp) & "|" &
             VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity()
         Dim cached As New KeyValuePair(Of String, SilaWorkspaceAuthorizationSnapshot)
         ' A hit also needs the memo's snapshot to still be the object on the module. After
@@ -145,7 +145,7 @@ Partial Public Class FrmMain
             End If
             For Each group In If(moduleDefinition.Groups, Enumerable.Empty(Of VelratoWorkspaceCommandGroupDefinition)()).
                 Where(Function(candidateGroup) candidateGroup IsNot Nothing AndAlso candidateGroup.Commands IsNot Nothing)
-                For Each command In If(group.Commands, Enumerable.Empty(Of VelratoWorkspaceCommandDefinition)()).
+                For Each command As VelratoWorkspaceCommandDefinition In If(group.Commands, Enumerable.Empty(Of VelratoWorkspaceCommandDefinition)()).
                     Where(Function(candidateCommand) candidateCommand IsNot Nothing)
                     Dim projectedKey = WorkspaceCatalogProjectionKey(
                         WorkspaceCatalogCommandGroupPageName(moduleDefinition, group),

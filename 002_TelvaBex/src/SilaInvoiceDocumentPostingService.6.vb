@@ -70,7 +70,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         ' These snapshots are taken after the reversal but before the state update. The update
         ' must leave all four unchanged.
         Dim effectSnapshot = SilaInventoryValuationReplayService.CaptureSourceSnapshot(con, tx, request.FatoraID, request.SheetID)
-        Dim fiscalLineage = CaptureEffectiveLineage(con, tx, 0, 0)
+        Dim fiscalLineage = CaptureEffectiveLifecycleLineage(con, tx, 0, 0)
         Dim sourceDetails = CaptureEffectiveLifecycleSourceDetails(con, tx, request.FatoraID, request.SheetID, False)
         Dim effectiveLineage = CaptureEffectiveLifecycleLineage(con, tx, request.FatoraID, request.SheetID)
         ' Rows(0) throws if the header is gone. Any column that differs from the first read means
@@ -106,7 +106,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         Next
         ' Lineage spans the whole link table, so a change to any linked document, not only this
         ' one, aborts and rolls back the transaction.
-        If effectiveLineage <> CaptureEffectiveLifecycleLineage(con, tx, request.FatoraID, request.SheetID) OrElse sourceDetails <> CaptureEffectiveLifecycleSourceDetails(con, tx, request.FatoraID, request.SheetID, False) OrElse effectSnapshot <> SilaInventoryValuationReplayService.CaptureSourceSnapshot(con, tx, request.FatoraID, request.SheetID) OrElse fiscalLineage <> CaptureEffectiveLineage(con, tx, 0, 0) Then
+        If effectiveLineage <> CaptureEffectiveLifecycleLineage(con, tx, request.FatoraID, request.SheetID) OrElse sourceDetails <> CaptureEffectiveLifecycleSourceDetails(con, tx, request.FatoraID, request.SheetID, False) OrElse effectSnapshot <> SilaInventoryValuationReplayService.CaptureSourceSnapshot(con, tx, request.FatoraID, request.SheetID) OrElse fiscalLineage <> CaptureEffectiveLifecycleLineage(con, tx, 0, 0) Then
             Throw New DBConcurrencyException("غيرت دورة المصدر أثراً أو قيداً أو عداً تاريخياً؛ يلزم التراجع الكامل.")
         End If
         ' Authorization is repeated at the "Final" stage against the row as updated.
@@ -130,7 +130,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
                 AppendEffectiveLifecycleRow(builder, headerRow)
             Next
         End If
-        For Each sql In {"SELECT * FROM dbo.TblFatoraHaraka WITH(HOLDLOCK) WHERE FatoraID=@id AND DocumentType=@sheet ORDER BY IDNumber",
+        For Each sql As String In {"SELECT * FROM dbo.TblFatoraHaraka WITH(HOLDLOCK) WHERE FatoraID=@id AND DocumentType=@sheet ORDER BY IDNumber",
                          "SELECT * FROM dbo.TblQaidNo WITH(HOLDLOCK) WHERE DocumentID=@id AND DocumentType=@sheet ORDER BY QaidID",
                          "SELECT * FROM dbo.TblQaid WITH(HOLDLOCK) WHERE DocumentID=@id AND DocumentType=@sheet ORDER BY IDNumber",
                          "SELECT * FROM dbo.TblInvoiceJournalCostLeg WITH(HOLDLOCK) WHERE FatoraID=@id AND DocumentType=@sheet ORDER BY JournalLineID"}
