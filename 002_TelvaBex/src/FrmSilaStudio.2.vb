@@ -17,10 +17,7 @@ Partial Public Class FrmSilaStudio
     Private parameterRows As DataTable
     ''' <summary>Source of the current dataset ("params" = filters, "raw_params" = raw parameters).</summary>
     Private parameterSource As JObject
-    Private periodFromKey As String
-    Private periodToKey As String
     Private parametersShown As Boolean
-    Private ReadOnly parameterLabels As Dictionary(Of String, String)
     Private sendAccountId As String
     Private sendRun As Guid
     Private sendHash As String

@@ -18,7 +18,6 @@ Partial Public Class FrmSilaStudio
     Private rendered As VelratoReportStudioRendered
 
     Private conversationRows As DataTable
-    Private Shared ReadOnly DefaultSuggestions As String()
 
     Friend WithEvents ReadyHintLabel As DevExpress.XtraEditors.LabelControl
     Friend WithEvents Commands As System.Windows.Forms.FlowLayoutPanel
@@ -144,7 +143,6 @@ Partial Public Class FrmSilaStudio
     ' Show the question's answers as buttons; when there are more than fit,
     ' the last button offers the rest.
     Private pendingChoices As JArray
-    Private pendingQuestion As String
 
     Private Sub ShowChoices(question As String, choices As JArray)
         Me.pendingQuestion = If(question, "")

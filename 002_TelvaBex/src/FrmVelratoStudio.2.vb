@@ -12,7 +12,7 @@ Imports Npgsql
 Imports NpgsqlTypes
 Imports Newtonsoft.Json.Linq
 
-Partial Public Class FrmVelratoStudio
+Partial Public Class FrmSilaStudio
     Inherits DevExpress.XtraEditors.XtraForm
 
     Private ReadOnly lifetime As CancellationTokenSource = New CancellationTokenSource
@@ -42,6 +42,11 @@ Partial Public Class FrmVelratoStudio
         hostless = withoutHost
         InitializeConversation()
         InitializeParameters()
+    End Sub
+
+    ''' <summary>The main form's studio: the analyst brain, hosted by the program.</summary>
+    Public Sub New()
+        Me.New(Function() New SilaStudioAnalystBrain(), False)
     End Sub
 
     Private Sub ApplyCatalog(ByVal catalog As JObject)

@@ -8,7 +8,7 @@ Imports DevExpress.XtraGrid.Views.Grid
 Imports DevExpress.XtraPivotGrid
 Imports DevExpress.XtraEditors
 
-Partial Public Class FrmVelratoStudio
+Partial Public Class FrmSilaStudio
     Inherits DevExpress.XtraEditors.XtraForm
 
     ''' <summary>

@@ -8,7 +8,7 @@ Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 Imports ZaldaTor.Core
 
-Partial Public Class FrmVelratoStudio
+Partial Public Class FrmSilaStudio
     Inherits DevExpress.XtraEditors.XtraForm
 
 #Region "حالة الشاشة"

@@ -1,4 +1,4 @@
-Partial Public Class FrmVelratoStudio
+Partial Public Class FrmSilaStudio
     Inherits DevExpress.XtraEditors.XtraForm
 
 End Class
