@@ -88,7 +88,7 @@ ORDER BY t.TypeName"
         FendaTraedAssetService.EnsureFixedAssetSchema(True)
         ' These names equal column aliases in BuildAssetCardSql. Renaming an alias there needs the
         ' same change here.
-        Return VelratoClassifiedStatementRows.ReadDetailRows(BuildAssetCardSql(assetId),
+        Return SilaClassifiedStatementRows.ReadDetailRows(BuildAssetCardSql(assetId),
             New String() {"تكلفة", "مجمع مستبعد", "قيمة دفترية", "متحصلات"}, "البيان", 60)
     End Function
 
@@ -116,7 +116,7 @@ ORDER BY t.TypeName"
 
     Public Function GetDisposalReport(ByVal fromDate As Date, ByVal toDate As Date) As DataTable
         FendaTraedAssetService.EnsureFixedAssetSchema(True)
-        Return VelratoClassifiedStatementRows.ReadDetailRows(BuildDisposalSql(fromDate, toDate),
+        Return SilaClassifiedStatementRows.ReadDetailRows(BuildDisposalSql(fromDate, toDate),
             New String() {"تكلفة مستبعدة", "مجمع مستبعد", "قيمة دفترية", "متحصلات", "ربح/خسارة"}, "البيان", 60)
     End Function
 

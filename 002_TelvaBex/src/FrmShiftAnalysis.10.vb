@@ -321,7 +321,7 @@ SELECT QaidID, DocumentNo, FormType_Number, DocumentTypeName, SheetName, Documen
 FROM AccountRows
 ORDER BY TreeName, DocumentDate, SaveTime, RowSort, QaidID, IDNumber"
 
-            Return VelratoClassifiedStatementRows.ReadRunningRows(Sql, 60)
+            Return SilaClassifiedStatementRows.ReadRunningRows(Sql, 60)
         Catch
             Return Dt
         End Try

@@ -170,7 +170,7 @@ ORDER BY ISNULL(cp.FullPath,N''), ISNULL(c.ItemName, a.ItemName), ISNULL(st.Stor
     Private Function GetItemJardData() As DataTable
         Dim WrkID As Object = OBJ.ToDec(SelectedShiftID)
         Dim unlinkedShiftFilter As String = BuildUnlinkedItemJardShiftFilter()
-        Return VelratoClassifiedStatementRows.ReadDetailRows(CStr("
+        Return SilaClassifiedStatementRows.ReadDetailRows(CStr("
 SELECT b.IDNumber AS GridIndex,
        b.IDNumber,
        a.DocumentDate,

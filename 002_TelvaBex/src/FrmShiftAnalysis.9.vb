@@ -29,7 +29,7 @@ Partial Public Class FrmShiftAnalysis
         Dim documentTypeFilter As String = If(OBJ.ToDec(baseDocumentType) = 0, "", "  AND s.DocumentType=" & OBJ.ToDec(baseDocumentType) & Environment.NewLine)
         Dim auditWhere = GetAuditWhereClause("a", FatoraViewMode)
 
-        Return VelratoClassifiedStatementRows.ReadDetailRows($"
+        Return SilaClassifiedStatementRows.ReadDetailRows($"
 SELECT a.FatoraID,
        a.FatoraID AS DocumentID,
        a.DocumentNo,
@@ -74,7 +74,7 @@ ORDER BY a.DocumentDate, a.SaveTime, a.FatoraID",
 
         ' The cash debit and credit come only from journal lines on the shift's cash account. A
         ' receipt not posted to that account shows zero in both.
-        Return VelratoClassifiedStatementRows.ReadDetailRows($"
+        Return SilaClassifiedStatementRows.ReadDetailRows($"
 SELECT a.EsalID,
        a.EsalID AS DocumentID,
        a.DocumentNo,
@@ -180,7 +180,7 @@ ORDER BY h.IDNumber DESC"
         ' In a restricted session, the document id and description are blanked unless the document
         ' link is reliable, and an extra restriction is appended to the filter.
         If SilaDocumentClassification.IsRestrictedSession() Then
-            Dim reliableDocumentLink = VelratoClassifiedStatementRows.UserHistoryHasReliableDocumentLink("s")
+            Dim reliableDocumentLink = SilaClassifiedStatementRows.UserHistoryHasReliableDocumentLink("s")
             Dim classifiedSql = $"
 SELECT h.IDNumber,
        ISNULL(u.UserName,N'') AS UserName,
@@ -202,7 +202,7 @@ LEFT JOIN TblUser u ON u.UserNo=h.UserNo
 LEFT JOIN TblSheet s ON s.SheetID=h.DocumentType
 LEFT JOIN TblDocumentType dt ON dt.DocumentType=s.DocumentType
 WHERE h.UserNo={userNo}
-  AND DATEADD(SECOND, DATEDIFF(SECOND, 0, ISNULL(h.EventTime,'00:00:00')), CAST(h.EventDate AS datetime)) BETWEEN '{startStr}' AND '{endStr}'{VelratoClassifiedStatementRows.RestrictedUserHistoryCondition("h", "s")}
+  AND DATEADD(SECOND, DATEDIFF(SECOND, 0, ISNULL(h.EventTime,'00:00:00')), CAST(h.EventDate AS datetime)) BETWEEN '{startStr}' AND '{endStr}'{SilaClassifiedStatementRows.RestrictedUserHistoryCondition("h", "s")}
 ORDER BY h.IDNumber DESC"
             Return VelratoReadOnlyDataLoader.ExecuteDataTable(classifiedSql, 30)
         End If

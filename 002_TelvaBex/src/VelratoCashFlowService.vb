@@ -1305,7 +1305,7 @@ Public NotInheritable Class VelratoCashFlowService
             "       AND ISNULL(n.IsQaidFirst,0)<>1 AND ISNULL(n.IsQaidLast,0)<>1 " & ActiveJournalFilter("q", "n") & cteBranchFilter, ")",
             "SELECT q.IDNumber, q.QaidID, n.DocumentType, n.DocumentID,",
             If(SilaDocumentClassification.IsRestrictedSession(),
-                "CASE WHEN 1=1" & VelratoClassifiedStatementRows.RestrictedJournalCondition("n") & " THEN 1 ELSE 0 END AS RestrictedLine,",
+                "CASE WHEN 1=1" & SilaClassifiedStatementRows.RestrictedJournalCondition("n") & " THEN 1 ELSE 0 END AS RestrictedLine,",
                 "CAST(0 AS int) AS RestrictedLine,"),
             "       ISNULL(n.DocumentNo,N'') AS DocumentNo,",
             "       ISNULL(s.SheetName,N'') AS DocumentTypeName,",
