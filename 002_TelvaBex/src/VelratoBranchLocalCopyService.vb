@@ -188,7 +188,7 @@ Public NotInheritable Class VelratoBranchLocalCopyService
         End If
 
         ' This runs on every pass, but only when the local database is a branch database.
-        If VelratoBranchLicenceRuntime.IsBranchDatabase(localCs) Then OutboxStarter.Invoke(localCs)
+        If SilaBranchLicenceRuntime.IsBranchDatabase(localCs) Then OutboxStarter.Invoke(localCs)
 
         Dim cloudDevice = VelratoBranchRemoteCopy.CloudDeviceLoader.Invoke(branchDb)
         Dim online As Boolean

@@ -1003,7 +1003,7 @@ Public NotInheritable Class VelratoStartupCoordinator
                                               End Try
                                               ' A grant is honoured only over a branch database
                                               ' connection.
-                                              If Not VelratoBranchLicenceRuntime.IsBranchDatabase(connectionString) Then Return Nothing
+                                              If Not SilaBranchLicenceRuntime.IsBranchDatabase(connectionString) Then Return Nothing
                                               Dim grantDecision = SilaBranchStartupIdentity.GrantDecision(company, SilaBranchStartupIdentity.OnlineRegistryConnection(), machineHash, False)
                                               If grantDecision Is Nothing OrElse Not grantDecision.Allowed Then Return Nothing
                                               VelratoBranchLicence.MarkSeen(Nothing, company, DateTime.UtcNow)
