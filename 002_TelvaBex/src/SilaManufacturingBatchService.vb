@@ -447,7 +447,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
             sheet,
             expectedSnapshot,
             Sub(con, tx)
-                ReloadOutput(con, tx, invoice, sheet, output, rawStore, replaceManual)
+                UpdateOutput(con, tx, invoice, sheet, output, rawStore, replaceManual)
             End Sub)
     End Function
 

@@ -7,8 +7,7 @@ Imports System.Linq
 
 Partial Public NotInheritable Class SilaManufacturingBatchService
 
-    Public Sub AddOutput(invoiceID As Long, sheetType As Long, output As SilaManufacturingBatchOutput, Optional storeID As Long = 0, Optional loadRecipe As Boolean = False)
-        WithConnection(Sub(con, tx)
+    Public Shared Sub AddOutput(con As SqlConnection, tx As SqlTransaction, invoiceID As Long, sheetType As Long, output As SilaManufacturingBatchOutput, Optional storeID As Long = 0, Optional loadRecipe As Boolean = False)
                            ' A new output must arrive unsaved, with OutputLineID 0; any other ID
                            ' is rejected before anything is read or written.
                            If output Is Nothing OrElse output.OutputLineID <> 0 Then Throw New InvalidOperationException("هوية المنتج الجديد يجب أن تكون غير محفوظة.")
@@ -33,11 +32,9 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
                            If storeID <= 0 Then storeID = Convert.ToInt64(N(header, "StoreID", 0D))
                            If loadRecipe Then LoadRecipeIntoDraft(con, tx, invoiceID, sheetType, copy, storeID, header, True, False)
                            RefreshDraftCosts(con, tx, invoiceID, sheetType, document.AllocationMode)
-                       End Sub)
     End Sub
 
-    Public Sub UpdateOutput(invoiceID As Long, sheetType As Long, output As SilaManufacturingBatchOutput, Optional storeID As Long = 0, Optional incremental As Boolean = False)
-        WithConnection(Sub(con, tx)
+    Public Shared Sub UpdateOutput(con As SqlConnection, tx As SqlTransaction, invoiceID As Long, sheetType As Long, output As SilaManufacturingBatchOutput, Optional storeID As Long = 0, Optional incremental As Boolean = False)
                            Dim document = Load(con, tx, invoiceID, sheetType, True)
                            Dim header = ReadHeader(con, tx, invoiceID, sheetType, True, True)
                            ' Updates apply only to an output line already stored on this sheet;
@@ -57,11 +54,9 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
                            If storeID <= 0 Then storeID = Convert.ToInt64(N(header, "StoreID", 0D))
                            RescaleRecipeContributions(con, tx, invoiceID, sheetType, copy, storeID, header, incremental)
                            RefreshDraftCosts(con, tx, invoiceID, sheetType, document.AllocationMode)
-                       End Sub)
     End Sub
 
-    Public Sub DeleteOutput(invoiceID As Long, sheetType As Long, outputLineID As Long)
-        WithConnection(Sub(con, tx)
+    Public Shared Sub DeleteOutput(con As SqlConnection, tx As SqlTransaction, invoiceID As Long, sheetType As Long, outputLineID As Long)
                            Dim document = Load(con, tx, invoiceID, sheetType, True)
                            If Not document.Outputs.Any(Function(output) output.OutputLineID = outputLineID) Then Throw New InvalidOperationException("المنتج غير موجود في المذكرة.")
                            EnsureMetadata(con, tx, invoiceID, sheetType, document.AllocationMode, document.AnchorMovementID)
@@ -70,11 +65,9 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
                            ' The count comes from before the delete, so costs are refreshed only
                            ' when at least one output remains.
                            If document.Outputs.Count > 1 Then RefreshDraftCosts(con, tx, invoiceID, sheetType, document.AllocationMode)
-                       End Sub)
     End Sub
 
-    Public Sub SaveContributions(invoiceID As Long, sheetType As Long, contributions As IEnumerable(Of VelratoManufacturingBatchContribution))
-        WithConnection(Sub(con, tx)
+    Public Shared Sub SaveContributions(con As SqlConnection, tx As SqlTransaction, invoiceID As Long, sheetType As Long, contributions As IEnumerable(Of VelratoManufacturingBatchContribution))
                            Dim document = Load(con, tx, invoiceID, sheetType, True)
                            EnsureMetadata(con, tx, invoiceID, sheetType, document.AllocationMode, document.AnchorMovementID)
                            EnsureLegacyContributions(con, tx, invoiceID, sheetType, document.Outputs)
@@ -132,11 +125,9 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
                                Throw New DBConcurrencyException("هوية أحد تخصيصات الخام لا تخص المذكرة أو مكررة.")
                            End If
                            RefreshDraftCosts(con, tx, invoiceID, sheetType, document.AllocationMode)
-                       End Sub)
     End Sub
 
-    Public Sub AddRawContribution(invoiceID As Long, sheetType As Long, outputLineID As Long, rawLineID As Long, baseQuantity As Decimal)
-        WithConnection(Sub(con, tx)
+    Public Shared Sub AddRawContribution(con As SqlConnection, tx As SqlTransaction, invoiceID As Long, sheetType As Long, outputLineID As Long, rawLineID As Long, baseQuantity As Decimal)
                            Dim document = Load(con, tx, invoiceID, sheetType, True)
                            If Not document.Outputs.Any(Function(output) output.OutputLineID = outputLineID) Then Throw New InvalidOperationException("المنتج غير موجود في المذكرة.")
                            EnsureMetadata(con, tx, invoiceID, sheetType, document.AllocationMode, document.AnchorMovementID)
@@ -155,21 +146,17 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
                            ' Planned and actual quantities both start at the requested amount, and
                            ' the row is flagged manual.
                            InsertContribution(con, tx, invoiceID, sheetType, New VelratoManufacturingBatchContribution With {.OutputLineID = outputLineID, .RawLineID = rawLineID, .RawItemID = Convert.ToInt64(N(row, "ItemID", 0D)), .RawUnitID = Convert.ToInt64(N(row, "UnitID", 0D)), .RawUnitFactor = N(row, "UnitKmia", 1D), .RawStoreID = Convert.ToInt64(N(row, "StoreID", 0D)), .SlahiaDate = D(row, "SlahiaDate"), .PlannedBaseQuantity = baseQuantity, .ActualBaseQuantity = baseQuantity, .IsManual = True})
-                       End Sub)
     End Sub
 
-    Public Sub ResyncRawContributions(invoiceID As Long, sheetType As Long, rawLineID As Long)
-        WithConnection(Sub(con, tx)
+    Public Shared Sub ResyncRawContributions(con As SqlConnection, tx As SqlTransaction, invoiceID As Long, sheetType As Long, rawLineID As Long)
                            ' Load runs after the resync, within the same transaction, before costs
                            ' are refreshed.
                            ResyncRawContributions(con, tx, invoiceID, sheetType, rawLineID)
                            Dim document = Load(con, tx, invoiceID, sheetType, True)
                            RefreshDraftCosts(con, tx, invoiceID, sheetType, document.AllocationMode)
-                       End Sub)
     End Sub
 
-    Public Sub MutateTrackedRawInputs(invoiceID As Long, sheetType As Long, rawLineID As Long, mutate As Action(Of SqlConnection, SqlTransaction))
-        WithConnection(Sub(con, tx)
+    Public Shared Sub MutateTrackedRawInputs(con As SqlConnection, tx As SqlTransaction, invoiceID As Long, sheetType As Long, rawLineID As Long, mutate As Action(Of SqlConnection, SqlTransaction))
                            Dim document = Load(con, tx, invoiceID, sheetType, True)
                            EnsureMetadata(con, tx, invoiceID, sheetType, document.AllocationMode, document.AnchorMovementID)
                            EnsureLegacyContributions(con, tx, invoiceID, sheetType, document.Outputs)
@@ -182,22 +169,17 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
                            ' Allocations are resynced only after the guard passes.
                            ResyncRawContributions(con, tx, invoiceID, sheetType, rawLineID)
                            RefreshDraftCosts(con, tx, invoiceID, sheetType, document.AllocationMode)
-                       End Sub)
     End Sub
 
     ''' <summary>
     ''' All statements share one connection and transaction.
     ''' </summary>
-    Private Sub ExecuteStatements(ParamArray statements() As String)
-        WithConnection(Sub(con, tx)
+    Private Shared Sub ExecuteStatements(con As SqlConnection, tx As SqlTransaction, ParamArray statements() As String)
                            For Each statement In statements : Execute(con, tx, statement) : Next
-                       End Sub)
     End Sub
 
-    Private Sub InsertMovementValues(values As Dictionary(Of String, Object))
-        WithConnection(Sub(con, tx)
+    Private Shared Sub InsertMovementValues(con As SqlConnection, tx As SqlTransaction, values As Dictionary(Of String, Object))
                            InsertValues(con, tx, "TblFatoraHaraka", values, "IDNumber")
-                       End Sub)
     End Sub
 
 End Class
