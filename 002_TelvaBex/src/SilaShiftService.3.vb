@@ -146,7 +146,7 @@ Partial Public Module SilaShiftService
         ' blocking wait does not hold the UI thread's context that the awaited task would need.
         Dim updateShiftResult As SilaShiftCloseResult = Task.Run(
             Async Function() As Task(Of SilaShiftCloseResult)
-                Return Await OBJ.ExecuteWrites(sb.ToString(), abs_col)
+                Return Await ExecuteShiftCloseCommandAsync(sb.ToString(), currentShiftID)
             End Function).GetAwaiter().GetResult()
 
         If Not updateShiftResult.IsSuccess Then
