@@ -61,4 +61,62 @@ Partial Public NotInheritable Class SilaReportWizardService
         draft.PendingSlotIndex = index
         Return draft.Slots(index)
     End Function
+
+    ' Invoice reports on the sales side, where a shipping company is recorded on the invoice.
+    Private Shared ReadOnly ShippingOptionKeys As String() = {"imsales", "imsalesreturn", "imtempsales", "smove", "stotal", "sprofit", "sbycust", "sbyitem"}
+
+    ' The optional filters that the plan's entities do not carry: sales rep, shipping company and
+    ' work order, each only when its slot was answered and not skipped.
+    Private Shared Function BuildOptionFilters(option1 As SilaReportWizardOption, draft As SilaReportWizardDraft) As List(Of VelratoPlanFilter)
+        Dim filters As New List(Of VelratoPlanFilter)()
+        If option1 Is Nothing OrElse draft Is Nothing Then Return filters
+        Dim mandob = GetSlot(draft, "mandob")
+        If mandob IsNot Nothing AndAlso Not mandob.Skipped Then
+            If mandob.ValueId.HasValue AndAlso mandob.ValueId.Value > 0 Then
+                filters.Add(New VelratoPlanFilter() With {.Field = "mandob_id", .Operator = "=", .Value = mandob.ValueId.Value.ToString(Globalization.CultureInfo.InvariantCulture)})
+            ElseIf GetSlotValue(draft, "mandob") <> "" Then
+                filters.Add(New VelratoPlanFilter() With {.Field = "mandob_name", .Operator = "=", .Value = GetSlotValue(draft, "mandob")})
+            End If
+        End If
+        If GetSlotValue(draft, "shipping") <> "" Then
+            filters.Add(New VelratoPlanFilter() With {.Field = "shipping_company_name", .Operator = "=", .Value = GetSlotValue(draft, "shipping")})
+        End If
+        Dim workOrder = GetSlot(draft, "work_order")
+        If workOrder IsNot Nothing AndAlso Not workOrder.Skipped AndAlso workOrder.ValueId.HasValue AndAlso workOrder.ValueId.Value > 0 Then
+            filters.Add(New VelratoPlanFilter() With {.Field = "work_order_id", .Operator = "=", .Value = workOrder.ValueId.Value.ToString(Globalization.CultureInfo.InvariantCulture)})
+        End If
+        Return filters
+    End Function
+
+    ' The shipping slot is asked only for sales-side invoice reports.
+    Private Shared Function ShouldAskInvoiceMovementShippingSlot(draft As SilaReportWizardDraft) As Boolean
+        Return draft IsNot Nothing AndAlso ShippingOptionKeys.Contains(If(draft.OptionKey, "").Trim(), StringComparer.OrdinalIgnoreCase)
+    End Function
+
+    ' A work order is asked only where the work-orders module is available.
+    Private Shared Function ShouldAskInvoiceMovementWorkOrderSlot(draft As SilaReportWizardDraft) As Boolean
+        Return draft IsNot Nothing AndAlso VelratoModuleAccessService.ScopeAvailable("WorkOrders")
+    End Function
+
+    Private Shared Function ShouldAskReceiptMovementWorkOrderSlot(draft As SilaReportWizardDraft) As Boolean
+        Return draft IsNot Nothing AndAlso VelratoModuleAccessService.ScopeAvailable("WorkOrders")
+    End Function
+
+    ' A request to create, change or remove data rather than to read a report.
+    Private Shared Function LooksLikeWriteRequest(normalized As String) As Boolean
+        Return ContainsAnyNormalized(normalized, {"اضف", "أضف", "اضافة", "إضافة", "احذف", "حذف", "عدل", "تعديل", "سجل", "أنشئ", "انشئ", "اعمل فاتورة", "اصدر فاتورة", "رحل", "ثبت", "اعتمد", "الغ", "إلغاء"})
+    End Function
+
+    ' While a wizard waits for an answer: a message that is a new request of its own (a command,
+    ' a write request, or another report the program recognises) and not an answer to the step.
+    Private Shared Function LooksLikeNewExplicitNonWizardRequest(text As String) As Boolean
+        Dim value As String = If(text, "").Trim()
+        If value = "" Then Return False
+        If value.StartsWith("/", StringComparison.Ordinal) Then Return True
+        Dim normalized As String = SilaIntentFrameService.NormalizeIntentText(value)
+        Return LooksLikeWriteRequest(normalized) OrElse
+               SilaTrialBalanceReportService.LooksLikeTrialBalanceRequest(value) OrElse
+               SilaFinalReportService.LooksLikeFinalReportRequest(value) OrElse
+               SilaAccountingInsightService.LooksLikeAccountingInsightRequest(value)
+    End Function
 End Class
