@@ -104,7 +104,8 @@ Partial Public NotInheritable Class SilaReportWizardService
 
     ' A request to create, change or remove data rather than to read a report.
     Private Shared Function LooksLikeWriteRequest(normalized As String) As Boolean
-        Return ContainsAnyNormalized(normalized, {"اضف", "أضف", "اضافة", "إضافة", "احذف", "حذف", "عدل", "تعديل", "سجل", "أنشئ", "انشئ", "اعمل فاتورة", "اصدر فاتورة", "رحل", "ثبت", "اعتمد", "الغ", "إلغاء"})
+        ' Whole imperative words only, so report words such as "معدل" or "سجل الحركات" do not count.
+        Return Text.RegularExpressions.Regex.IsMatch(If(normalized, ""), "(^|\s)(اضف|أضف|احذف|عدل|انشئ|أنشئ|رحل|ثبت|اعتمد|اعمل فاتورة|اصدر فاتورة|أصدر فاتورة)(\s|$)")
     End Function
 
     ' While a wizard waits for an answer: a message that is a new request of its own (a command,
