@@ -1,0 +1,15 @@
+Partial Public NotInheritable Class SilaInventoryValuationReplayService
+
+    Partial Private NotInheritable Class EffectiveQuantityChange
+        ''' <summary>
+        ''' True when the changed movement falls inside a count taken on countDate at
+        ''' countMovementID: it is dated earlier, or on the same day with an event order at or
+        ''' before the count movement (the order the replay inserts count corrections in).
+        ''' </summary>
+        Public Function IsEffectiveOn(countDate As Date, countMovementID As Long) As Boolean
+            If Row Is Nothing OrElse Not Row.Table.Columns.Contains("DocumentDate") OrElse Row.IsNull("DocumentDate") Then Return False
+            Dim movementDate = CDate(Row("DocumentDate")).Date
+            Return movementDate < countDate.Date OrElse (movementDate = countDate.Date AndAlso SourceEventOrder(Row) <= countMovementID)
+        End Function
+    End Class
+End Class
