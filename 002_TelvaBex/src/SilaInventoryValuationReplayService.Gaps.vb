@@ -1,5 +1,4 @@
 Partial Public NotInheritable Class SilaInventoryValuationReplayService
-
     Partial Private NotInheritable Class EffectiveQuantityChange
         ''' <summary>
         ''' True when the changed movement falls inside a count taken on countDate at
@@ -12,4 +11,12 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
             Return movementDate < countDate.Date OrElse (movementDate = countDate.Date AndAlso SourceEventOrder(Row) <= countMovementID)
         End Function
     End Class
+
+    ''' <summary>
+    ''' True when a ledger movement changes its item card: a stocked item (not a service, type 1)
+    ''' that moves a quantity in or out.
+    ''' </summary>
+    Private Shared Function MovementCardImpacted(row As DataRow) As Boolean
+        Return row IsNot Nothing AndAlso L(row, "ItemType") <> 1 AndAlso (N(row, "KmiaShra") <> 0D OrElse N(row, "KmiaPay") <> 0D)
+    End Function
 End Class
