@@ -148,7 +148,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
                            InsertContribution(con, tx, invoiceID, sheetType, New VelratoManufacturingBatchContribution With {.OutputLineID = outputLineID, .RawLineID = rawLineID, .RawItemID = Convert.ToInt64(N(row, "ItemID", 0D)), .RawUnitID = Convert.ToInt64(N(row, "UnitID", 0D)), .RawUnitFactor = N(row, "UnitKmia", 1D), .RawStoreID = Convert.ToInt64(N(row, "StoreID", 0D)), .SlahiaDate = D(row, "SlahiaDate"), .PlannedBaseQuantity = baseQuantity, .ActualBaseQuantity = baseQuantity, .IsManual = True})
     End Sub
 
-    Public Shared Sub ResyncRawContributions(con As SqlConnection, tx As SqlTransaction, invoiceID As Long, sheetType As Long, rawLineID As Long)
+    Public Shared Sub ResyncRawContributionsAndCosts(con As SqlConnection, tx As SqlTransaction, invoiceID As Long, sheetType As Long, rawLineID As Long)
                            ' Load runs after the resync, within the same transaction, before costs
                            ' are refreshed.
                            ResyncRawContributions(con, tx, invoiceID, sheetType, rawLineID)
