@@ -79,7 +79,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
                            ' Positive IDs must all belong to this sheet and appear at most once;
                            ' ID 0 marks a new row. Any other input raises the concurrency error
                            ' below.
-                           If Not copy.Any(Function(part) part.ContributionID > 0 AndAlso Not existingIds.Contains(part.ContributionID)) AndAlso copy.Where(Function(part) part.ContributionID > 0).Select(Function(part) part.ContributionID).Distinct().Count() = copy.Count(Function(part) part.ContributionID > 0) Then
+                           If Not copy.Any(Function(part) part.ContributionID > 0 AndAlso Not existingIds.Contains(part.ContributionID)) AndAlso copy.Where(Function(part) part.ContributionID > 0).Select(Function(part) part.ContributionID).Distinct().Count() = Enumerable.Count(copy, Function(part) part.ContributionID > 0) Then
                                Dim actual = New HashSet(Of Long)()
                                For Each part In copy
                                    Dim row = existing.Rows.Cast(Of DataRow)().FirstOrDefault(Function(value) Convert.ToInt64(N(value, "ContributionID", 0D)) = part.ContributionID)
