@@ -74,12 +74,12 @@ Partial Public Class FrmChoseCombany
         Dim workingConnectionString = profile.ConnectionString(30)
         Return Await VelratoStartupCoordinator.StartCompanySession(Me,
             Sub()
-                TelvaBex.ConnectionString = workingConnectionString
-                TelvaBex.CompanyDatabase = profile.CompanyDatabase
+                VelratoConnectionSettings.CnDataBase = workingConnectionString
+                TelvaBexModule.Company_db = profile.CompanyDatabase
                 ' Set to Nothing so a business database from an earlier session does not carry
                 ' into the local session.
-                TelvaBex.BusinessDatabase = Nothing
-                CurrentCompanyName = caption
+                TelvaBexModule.DataBaseName = Nothing
+                SysCompanyName = caption
             End Sub,
             SilaBranchStartupIdentity.OnlineRegistryConnection(), profile.CompanyDatabase, automatic, Nothing, profile)
     End Function
@@ -114,9 +114,9 @@ Partial Public Class FrmChoseCombany
             Return Await VelratoStartupCoordinator.StartCompanySession(Me,
                 Sub()
                     DatabaseName = selectedDatabaseName
-                    ConnectionString = companyConnectionString
-                    CompanyDatabase = connectionProfile.CompanyDatabase
-                    CurrentCompanyName = selectedCompanyName
+                    VelratoConnectionSettings.CnDataBase = companyConnectionString
+                    TelvaBexModule.Company_db = connectionProfile.CompanyDatabase
+                    SysCompanyName = selectedCompanyName
                 End Sub, directRegistryConnection, selectedDatabaseName, automatic, Nothing, Nothing)
         Catch ex As Exception
             Trace.TraceError("SILA_COMPANY_STARTUP SELECTION_FAILED ErrorType=" & ex.GetType().FullName)
