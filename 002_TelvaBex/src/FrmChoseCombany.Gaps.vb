@@ -93,4 +93,10 @@ Partial Public Class FrmChoseCombany
     Private Sub GridView1_KeyDown(sender As Object, e As KeyEventArgs) Handles GridView1.KeyDown
         If e.KeyCode = Keys.Enter Then GridView1_DoubleClick(sender, e)
     End Sub
+
+    ''' <summary>The cloud open's connection step: the session takes the cloud company just authorized.</summary>
+    Private Function MarkSelectorCompleted() As Task
+        DataBaseName = SilaCloudRuntime.SelectedDatabase
+        Return Task.CompletedTask
+    End Function
 End Class

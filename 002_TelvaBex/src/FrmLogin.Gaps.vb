@@ -146,4 +146,15 @@ Partial Public Class FrmLogin
     Private Sub BtnHelp_Click(sender As Object, e As EventArgs) Handles BtnHelp.Click
         ZaldaTorRuntime.Open(Me, ZaldaTorEntryPoint.Login, Convert.ToString(DataBaseName), SysCompanyName)
     End Sub
+
+    ''' <summary>Set by a support sign-in; the TblUser sign-in of this form leaves it False.</summary>
+    Private IsSupportLogin As Boolean
+
+    ''' <summary>Claims the user's single desktop session; a support sign-in never claims.</summary>
+    Private Sub ClaimSingleUserSession()
+        Dim userNo = CLng(OBJ.ToDec(User))
+        If Not SilaUserSingleSession.ShouldClaim(userNo, IsSupportLogin) Then Return
+        Dim result = SilaUserSingleSession.Claim(OBJ.SQLconn.ConnectionString, userNo, SilaUserSingleSession.SourceDesktop, Environment.MachineName)
+        If result.ErrorText <> "" Then Trace.TraceWarning("SILA_SINGLE_SESSION CLAIM_FAILED " & result.ErrorText)
+    End Sub
 End Class

@@ -1,0 +1,29 @@
+''' <summary>
+''' Support-agent hooks of the login: diagnostics start when a sign-in meets a problem and stop
+''' once a sign-in succeeds. Each window is written to the trace with its duration.
+''' </summary>
+Public NotInheritable Class ZaldaTorAgent
+    Private Shared ReadOnly StateLock As New Object
+    Private Shared _loginDiagnosticsStartedUtc As DateTime?
+
+    Private Sub New()
+    End Sub
+
+    ''' <summary>A second start while diagnostics run keeps the first start time.</summary>
+    Public Shared Sub StartLoginDiagnostics()
+        SyncLock StateLock
+            If _loginDiagnosticsStartedUtc.HasValue Then Return
+            _loginDiagnosticsStartedUtc = DateTime.UtcNow
+        End SyncLock
+        Trace.TraceInformation("ZALDATOR_LOGIN_DIAGNOSTICS STARTED Machine=" & Environment.MachineName)
+    End Sub
+
+    Public Shared Sub StopLoginDiagnostics()
+        Dim started As DateTime?
+        SyncLock StateLock
+            started = _loginDiagnosticsStartedUtc
+            _loginDiagnosticsStartedUtc = Nothing
+        End SyncLock
+        If started.HasValue Then Trace.TraceInformation("ZALDATOR_LOGIN_DIAGNOSTICS STOPPED Seconds=" & CLng((DateTime.UtcNow - started.Value).TotalSeconds).ToString(Globalization.CultureInfo.InvariantCulture))
+    End Sub
+End Class
