@@ -57,4 +57,72 @@ Partial Public Class FrmMain
     Private Shared Function IsCurrentWorkspaceShortcut(currentShortcut As SilaWorkspaceShortcutDefinition, shortcut As SilaWorkspaceShortcutDefinition) As Boolean
         Return shortcut IsNot Nothing AndAlso String.Equals(shortcut.Key, currentShortcut.Key, StringComparison.Ordinal)
     End Function
+    ''' <summary>Reloads the user's saved shortcuts for the session key and binds the ones that still resolve; False when the load failed or went stale.</summary>
+    Private Async Function RefreshWorkspaceShortcutsAsync(sessionKey As VelratoWorkspaceShortcutSessionKey) As Task(Of Boolean)
+        If sessionKey Is Nothing Then Return False
+        Dim requestVersion = Threading.Interlocked.Increment(_workspaceShortcutRefreshVersion)
+        _workspaceShortcutSessionKey = sessionKey
+        Dim loadResult = Await _workspaceShortcutService.LoadResultAsync(sessionKey)
+        If Not loadResult.Success OrElse Not IsWorkspaceShortcutRequestCurrent(requestVersion, sessionKey) Then Return False
+        Dim authorizationCache As New Dictionary(Of String, SilaWorkspaceAuthorizationSnapshot)(StringComparer.OrdinalIgnoreCase)
+        _workspaceResolvedShortcuts.Clear()
+        For Each stored In loadResult.Items
+            Dim resolved = ResolveWorkspaceShortcut(stored, authorizationCache)
+            If resolved IsNot Nothing Then _workspaceResolvedShortcuts.Add(resolved)
+        Next
+        workspaceHome.BindShortcuts(_workspaceResolvedShortcuts)
+        RefreshWorkspaceShortcutBinders()
+        UpdateWorkspaceShortcutAction()
+        Return True
+    End Function
+
+    ''' <summary>Reloads the shortcuts for the current session (after permissions change).</summary>
+    Friend Sub RefreshWorkspaceShortcuts()
+        Dim ignored = RefreshWorkspaceShortcutsAsync(VelratoWorkspaceShortcutSessionKey.CaptureCurrent(Long.MinValue))
+    End Sub
+
+    ''' <summary>The commands the workspace catalog must cover: each allowed item link of each allowed group of the pages, in ribbon order.</summary>
+    Private Iterator Function EnumerateWorkspaceExpectedRibbonCommands(sourcePages As IEnumerable(Of DevExpress.XtraBars.Ribbon.RibbonPage)) As IEnumerable(Of WorkspaceExpectedRibbonCommand)
+        If sourcePages Is Nothing Then Return
+        For Each sourcePage In sourcePages
+            If sourcePage Is Nothing Then Continue For
+            For Each sourceGroup As DevExpress.XtraBars.Ribbon.RibbonPageGroup In sourcePage.Groups
+                If Not WorkspaceCatalogGroupAllowedForExpectation(sourceGroup, sourcePage) Then Continue For
+                Dim order = 0
+                For Each link As BarItemLink In sourceGroup.ItemLinks
+                    If WorkspaceCatalogExpectedItemCanBeCommand(link.Item, link) Then
+                        Dim caption = WorkspaceCatalogCleanCaption(link.DisplayCaption)
+                        If caption.Length = 0 Then caption = WorkspaceCatalogCleanCaption(link.Item.Caption)
+                        Yield New WorkspaceExpectedRibbonCommand With {.SourcePage = sourcePage, .SourceGroup = sourceGroup, .SourceItem = link.Item, .SourceLink = link, .ItemOrder = order, .Caption = caption}
+                    End If
+                    order += 1
+                Next
+            Next
+        Next
+    End Function
+
+    Private Shared Function WorkspaceCatalogModuleOwnsPage(definition As VelratoWorkspaceModuleDefinition, sourcePage As DevExpress.XtraBars.Ribbon.RibbonPage) As Boolean
+        Return definition IsNot Nothing AndAlso sourcePage IsNot Nothing AndAlso
+            (definition.SourcePage Is sourcePage OrElse String.Equals(definition.SourcePageName, sourcePage.Name, StringComparison.OrdinalIgnoreCase))
+    End Function
+
+    Private Shared Function WorkspaceCatalogCoverageGroupMatches(commandGroup As VelratoWorkspaceCommandGroupDefinition, sourceGroup As DevExpress.XtraBars.Ribbon.RibbonPageGroup) As Boolean
+        Return commandGroup IsNot Nothing AndAlso sourceGroup IsNot Nothing AndAlso
+            (commandGroup.SourceGroup Is sourceGroup OrElse String.Equals(commandGroup.SourceGroupName, sourceGroup.Name, StringComparison.OrdinalIgnoreCase))
+    End Function
+
+    ''' <summary>The module that owns the page and already holds a group built from the source group.</summary>
+    Private Shared Function WorkspaceCatalogCoverageOwnerMatches(definition As VelratoWorkspaceModuleDefinition, sourcePage As DevExpress.XtraBars.Ribbon.RibbonPage, sourceGroup As DevExpress.XtraBars.Ribbon.RibbonPageGroup) As Boolean
+        Return WorkspaceCatalogModuleOwnsPage(definition, sourcePage) AndAlso
+            definition.Groups.Any(Function(commandGroup) WorkspaceCatalogCoverageGroupMatches(commandGroup, sourceGroup))
+    End Function
+
+    ''' <summary>True when the command, placed in its group, projects to the expected key.</summary>
+    Private Function WorkspaceCatalogProjectionKeyMatches(expectedProjectionKey As String, commandGroup As VelratoWorkspaceCommandGroupDefinition, command As VelratoWorkspaceCommandDefinition) As Boolean
+        If String.IsNullOrEmpty(expectedProjectionKey) OrElse commandGroup Is Nothing Then Return False
+        Dim ownerPage = WorkspaceCatalogOwnerPage(commandGroup.SourceGroup)
+        Return String.Equals(expectedProjectionKey,
+                             WorkspaceCatalogProjectionKey(If(ownerPage Is Nothing, String.Empty, ownerPage.Name), commandGroup.SourceGroupName, command),
+                             StringComparison.OrdinalIgnoreCase)
+    End Function
 End Class
