@@ -46,4 +46,12 @@ Partial Public Class FrmWorkspaceReceipts
         End Get
     End Property
 
+    Public Sub New(profile As VelratoWorkspaceReceiptProfile, catalogModule As VelratoWorkspaceModuleDefinition, commands As List(Of SilaWorkspaceRibbonCommand), title As String)
+        Me.New()
+        ReceiptProfile = profile
+        If profile IsNot Nothing Then ModuleType = profile.ModuleType
+        ModuleDefinition = catalogModule
+        WorkspaceRibbonCommands = commands
+        If Not String.IsNullOrWhiteSpace(title) Then Text = title
+    End Sub
 End Class
