@@ -97,7 +97,7 @@ Partial Public Class FrmMain
         If _branchPendingBusy OrElse
             (Date.UtcNow - _branchPendingStamp).TotalSeconds < 30 Then Return
 
-        Dim localConnection As TelvaBex.VelratoConnectionSettings = TelvaBex.VelratoConnectionSettings.LocalCopy
+        Dim localConnection As TelvaBex.SilaBranchLocalProfile = TelvaBex.VelratoConnectionSettings.LocalCopy
         If localConnection Is Nothing Then Return
 
         _branchPendingBusy = True
