@@ -249,7 +249,7 @@ Partial Public Class FrmMain
             Dim userNo As Long = CLng(Val(Convert.ToString(User)))
             Dim machineName As String = Environment.MachineName
             ' The database work runs off the UI thread. The machine name is read before that.
-            Dim roundResult As ReminderRoundResult = Await Task.Run(Function() LoadReminderRound(connectionString, userNo, machineName))
+            Dim roundResult As ReminderRoundResult = Await Task.Run(Function() ReminderRound(connectionString, userNo, machineName))
 
             If Me.IsDisposed OrElse SilaCompanyLinkState.IsLost OrElse sessionKey <> VelratoSessionContext.Current.CacheKey Then
                 Exit Sub

@@ -125,4 +125,100 @@ Partial Public Class FrmMain
                              WorkspaceCatalogProjectionKey(If(ownerPage Is Nothing, String.Empty, ownerPage.Name), commandGroup.SourceGroupName, command),
                              StringComparison.OrdinalIgnoreCase)
     End Function
+    ''' <summary>Brings the active root's tab, the shortcut action and the interaction state up to date after a cancelled read.</summary>
+    Private Sub RefreshWorkspaceActiveChrome(activeRoot As Form)
+        If IsDisposed OrElse Disposing Then Return
+        If activeRoot IsNot Nothing AndAlso Not activeRoot.IsDisposed Then ApplyWorkspaceTabPresentation(activeRoot, activeRoot)
+        UpdateWorkspaceShortcutAction()
+        UpdateWorkspaceInteractionState()
+    End Sub
+
+    ''' <summary>Warms the workspace reference lists (sheets, document type names, stores) the home and shortcuts read.</summary>
+    Private Function BeginWorkspaceReferenceWarmup() As Task
+        Return VelratoWorkspaceReferenceCache.WarmAsync()
+    End Function
+
+    ''' <summary>
+    ''' With a shift of the user still open, asks before closing or switching; False keeps the
+    ''' program as it is. A Yes is remembered so the close that follows does not ask again.
+    ''' </summary>
+    Private Function ConfirmOpenShiftBeforeExit(caption As String, switching As Boolean) As Boolean
+        Dim openShift As Long = 0
+        Try
+            openShift = SilaShiftService.GetOpenShiftID(-1L)
+        Catch ex As Exception
+            Trace.TraceWarning("SILA_SHIFT_EXIT READ_FAILED " & ex.GetType().Name)
+        End Try
+        If openShift <> 0 AndAlso
+           XtraMessageBox.Show(Me, "لديك وردية مفتوحة لم تُغلق. هل تريد " & If(switching, "المتابعة", "إغلاق النظام") & " وترك الوردية مفتوحة؟",
+                               caption, MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then Return False
+        ShiftExitPromptHandled = True
+        Return True
+    End Function
+
+    ''' <summary>After the alerts center closes: the badge is read again, and a missing background service (which raises the alerts) is reported.</summary>
+    Private Sub CheckServiceExistanceOnClose(sender As Object, e As FormClosedEventArgs)
+        RemoveHandler DirectCast(sender, Form).FormClosed, AddressOf CheckServiceExistanceOnClose
+        If IsDisposed OrElse Disposing Then Return
+        RefreshSystemAlertsBadgeAsync()
+        Dim state = VelratoServiceInstaller.ServiceState.Unknown
+        Try
+            state = VelratoServiceInstaller.QueryState()
+        Catch ex As Exception
+            Trace.TraceWarning("SILA_SERVICE_CHECK FAILED " & ex.GetType().Name)
+        End Try
+        If state = VelratoServiceInstaller.ServiceState.NotInstalled Then
+            XtraMessageBox.Show(Me, "خدمة النظام غير مثبتة على هذا الجهاز، فلا تُجمع التنبيهات في الخلفية.", "التنبيهات", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        End If
+    End Sub
+
+    ''' <summary>The cloud status item: opens activation for the selected trial company.</summary>
+    Private Sub ShowCloudActivation()
+        Dim selected = SilaCloudRuntime.SelectedCloudCompany
+        If selected Is Nothing Then Return
+        Using activation As New frmActivate(selected)
+            activation.ShowDialog(Me)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' While online, judges this device's branch copy against the company once per company (at
+    ''' most once a minute while it can't be judged); a copy of another company is shown on the
+    ''' branch status line.
+    ''' </summary>
+    Private Async Sub ProveBranchBinding()
+        Dim key = BranchCompanyKey()
+        If _branchBindingBusy OrElse String.IsNullOrWhiteSpace(key) OrElse
+           String.Equals(_branchBindingDoneKey, key, StringComparison.OrdinalIgnoreCase) OrElse
+           (Date.UtcNow - _branchBindingStamp).TotalSeconds < 60 Then Return
+        Dim profile = VelratoBranchProfileStore.TryLoad(key)
+        If profile Is Nothing Then Return
+        _branchBindingBusy = True
+        Try
+            Dim companyConnection = OBJ.SQLconn.ConnectionString
+            Dim verdict = Await Task.Run(Function()
+                                             SilaBranchBinding.CacheCompany(key, companyConnection)
+                                             Return SilaBranchBinding.GuardOpen("online", profile)
+                                         End Function)
+            _branchBindingStamp = Date.UtcNow
+            If verdict <> SilaBranchBinding.Verdict.Unknown Then _branchBindingDoneKey = key
+            If verdict = SilaBranchBinding.Verdict.Other AndAlso Not IsDisposed AndAlso _branchItems IsNot Nothing Then _branchItems.ShowNotice(SilaBranchBinding.BlockedLine)
+        Catch ex As Exception
+            _branchBindingStamp = Date.UtcNow
+            Trace.TraceWarning("SILA_BRANCH_BINDING PROVE_FAILED " & ex.GetType().Name)
+        Finally
+            _branchBindingBusy = False
+        End Try
+    End Sub
+
+    ''' <summary>Progress of the branch send, shown on the wait form and the branch status line.</summary>
+    Private Sub UpdateSplashStatus(message As String)
+        If IsDisposed OrElse Disposing Then Return
+        If InvokeRequired Then
+            BeginInvoke(New Action(Of String)(AddressOf UpdateSplashStatus), message)
+            Return
+        End If
+        If DevExpress.XtraSplashScreen.SplashScreenManager.Default IsNot Nothing Then DevExpress.XtraSplashScreen.SplashScreenManager.Default.SetWaitFormDescription(message)
+        If _branchItems IsNot Nothing Then _branchItems.ShowNotice(message)
+    End Sub
 End Class
