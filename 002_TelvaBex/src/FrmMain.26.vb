@@ -194,7 +194,7 @@ Partial Public Class FrmMain
             If Not SilaCrmDesktop.HasLicense() Then
                 Return
             End If
-            Using picker As New Modules.CRM.FrmCrmPickParty()
+            Using picker As New FrmCrmPickParty()
                 ' A cancelled dialog and a party id of zero or less both count as no selection.
                 If picker.ShowDialog(Me) <> DialogResult.OK OrElse picker.SelectedPartyId <= 0 Then
                     Return
