@@ -157,4 +157,14 @@ Partial Public Class FrmLogin
         Dim result = SilaUserSingleSession.Claim(OBJ.SQLconn.ConnectionString, userNo, SilaUserSingleSession.SourceDesktop, Environment.MachineName)
         If result.ErrorText <> "" Then Trace.TraceWarning("SILA_SINGLE_SESSION CLAIM_FAILED " & result.ErrorText)
     End Sub
+
+    ''' <summary>Only a real user with a name is kept for presetting the next login.</summary>
+    Friend Shared Function CanRememberLoginUser(userNo As Long, userName As String) As Boolean
+        Return userNo > 0 AndAlso Not String.IsNullOrWhiteSpace(userName)
+    End Function
+
+    ''' <summary>Fills the NULL cells of a settings table with empty values, as the sign-in reads expect.</summary>
+    Friend Shared Sub ReplaceDbNullValues(dt As DataTable)
+        SilaTelegramAuthService.ReplaceDbNullValues(dt)
+    End Sub
 End Class

@@ -643,7 +643,7 @@ ORDER BY IDNumber"
         Next
     End Sub
 
-    Private Shared Sub ReplaceDbNullValues(dt As DataTable)
+    Friend Shared Sub ReplaceDbNullValues(dt As DataTable)
         If dt Is Nothing Then Exit Sub
 
         For Each tableRow As DataRow In dt.Rows
