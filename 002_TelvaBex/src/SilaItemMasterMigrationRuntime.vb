@@ -59,7 +59,7 @@ Public NotInheritable Class SilaItemMasterMigrationRuntime
     ''' <summary>Backs the company database up to the path the options give, then has the server verify the file.</summary>
     Private Shared Function CreateAndVerifyBackup(request As SilaItemMasterMigrationStartupRequest, options As VelratoItemMasterMigrationRuntimeOptions) As SilaItemMasterBackupResult
         If options.BackupPathProvider Is Nothing Then Return New SilaItemMasterBackupResult() With {.Diagnostic = "BACKUP_PATH_PROVIDER_MISSING"}
-        Dim target = options.BackupPathProvider(request)
+        Dim target = options.BackupPathProvider.Invoke(request)
         If target Is Nothing OrElse Not target.Succeeded OrElse String.IsNullOrWhiteSpace(target.BackupPath) Then
             Return New SilaItemMasterBackupResult() With {.Diagnostic = If(target?.Diagnostic, "BACKUP_PATH_UNAVAILABLE")}
         End If
@@ -83,7 +83,7 @@ Public NotInheritable Class SilaItemMasterMigrationRuntime
         Trace.TraceInformation("SILA_STARTUP_MIGRATION " & text)
         If options.DiagnosticLogPathProvider Is Nothing Then Return
         Try
-            Dim logPath = options.DiagnosticLogPathProvider()
+            Dim logPath = options.DiagnosticLogPathProvider.Invoke()
             IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(logPath))
             IO.File.AppendAllText(logPath, DateTime.UtcNow.ToString("o", Globalization.CultureInfo.InvariantCulture) & " " & text & Environment.NewLine)
         Catch ex As Exception When TypeOf ex Is IO.IOException OrElse TypeOf ex Is UnauthorizedAccessException
