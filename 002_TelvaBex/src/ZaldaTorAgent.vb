@@ -1,5 +1,5 @@
 ''' <summary>
-''' Support-agent hooks of the login: diagnostics start when a sign-in meets a problem and stop
+''' Support-agent hooks: login diagnostics start when a sign-in meets a problem and stop
 ''' once a sign-in succeeds. Each window is written to the trace with its duration.
 ''' </summary>
 Public NotInheritable Class ZaldaTorAgent
@@ -25,5 +25,14 @@ Public NotInheritable Class ZaldaTorAgent
             _loginDiagnosticsStartedUtc = Nothing
         End SyncLock
         If started.HasValue Then Trace.TraceInformation("ZALDATOR_LOGIN_DIAGNOSTICS STOPPED Seconds=" & CLng((DateTime.UtcNow - started.Value).TotalSeconds).ToString(Globalization.CultureInfo.InvariantCulture))
+    End Sub
+
+    ''' <summary>Opens the local support command log with the program the system gives text files.</summary>
+    Public Shared Sub OpenLocalCommandLog()
+        If Not IO.File.Exists(ZaldaTorCommandLog.LogPath) Then
+            DevExpress.XtraEditors.XtraMessageBox.Show("لا يوجد سجل أوامر على هذا الجهاز بعد.", "سجل الأوامر", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            Return
+        End If
+        Process.Start(New ProcessStartInfo(ZaldaTorCommandLog.LogPath) With {.UseShellExecute = True})
     End Sub
 End Class
