@@ -15,4 +15,11 @@ Partial Public Class FrmQaidHaraka
         Dim ids = WorkspaceSheetIDs.Where(Function(id) id > 0).Distinct().Select(Function(id) id.ToString(Globalization.CultureInfo.InvariantCulture))
         Return " AND " & sheetExpression & " IN (" & String.Join(",", ids) & ")"
     End Function
+
+    ''' <summary>Called on a new instance with the window of this report already open: that window searches again so it shows current records.</summary>
+    Public Sub RefreshCurrentRecordOpen(openForm As Form)
+        Dim target = TryCast(openForm, FrmQaidHaraka)
+        If target Is Nothing OrElse target.IsDisposed Then Return
+        target.BtnSearch.PerformClick()
+    End Sub
 End Class
