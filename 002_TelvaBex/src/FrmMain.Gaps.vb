@@ -221,4 +221,16 @@ Partial Public Class FrmMain
         If DevExpress.XtraSplashScreen.SplashScreenManager.Default IsNot Nothing Then DevExpress.XtraSplashScreen.SplashScreenManager.Default.SetWaitFormDescription(message)
         If _branchItems IsNot Nothing Then _branchItems.ShowNotice(message)
     End Sub
+
+    Private Sub BarScheduler_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarScheduler.ItemClick
+        ShowWorkspaceAwareForm(New FrmScheduler(), Me)
+    End Sub
+
+    Private Sub BarFatoraHajez_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarFatoraHajez.ItemClick
+        ShowWorkspaceAwareForm(New FrmBooking(), Me)
+    End Sub
+
+    Private Sub BarRoomHaraka_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarRoomHaraka.ItemClick
+        ShowWorkspaceAwareForm(New FrmRoomHajeHaraka(), Me)
+    End Sub
 End Class
