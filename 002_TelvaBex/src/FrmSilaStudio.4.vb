@@ -57,7 +57,7 @@ Partial Public Class FrmSilaStudio
         If loadFailure IsNot Nothing OrElse Not GenerateAllowed() Then
             AppendTurn(SpeakerUser, If(String.IsNullOrWhiteSpace(shown), user, shown))
             Dim say = If(loadFailure IsNot Nothing, LoadFailureText(), AiReasonText() & " التقارير الجاهزة والمحفوظة تعمل كما هي.")
-            AppendTurn(SpeakerSila, say)
+            AppendTurn(SpeakerVelrato, say)
             Status(say)
             Return
         End If
@@ -77,14 +77,14 @@ Partial Public Class FrmSilaStudio
         If IsDisposed Then Return
         FinishSteps(Not ok)
         If ok Then
-            AppendTurn(SpeakerSila, replyText)
+            AppendTurn(SpeakerVelrato, replyText)
             history.Add(New JObject(New JProperty("user", user), New JProperty("reply", If(replyText, ""))))
             ' Keep only the last 6 exchanges, dropping the oldest first.
             While history.Count > 6
                 history.RemoveAt(0)
             End While
         Else
-            AppendTurn(SpeakerSila, If(String.IsNullOrWhiteSpace(lastFailure), "لم يكتمل الطلب الآن. أعد المحاولة بعد قليل.", lastFailure))
+            AppendTurn(SpeakerVelrato, If(String.IsNullOrWhiteSpace(lastFailure), "لم يكتمل الطلب الآن. أعد المحاولة بعد قليل.", lastFailure))
             ' Put the typed text back for a retry only if it came from the box and nothing new was
             ' typed since.
             If String.IsNullOrWhiteSpace(shown) AndAlso PromptBox.Text = "" Then
