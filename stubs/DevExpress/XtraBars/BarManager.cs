@@ -29,6 +29,9 @@ namespace DevExpress.XtraBars
         public Bars Bars { get; private set; }
         public Collection<BarDockControl> DockControls { get; } = new Collection<BarDockControl>();
         public int MaxItemId { get; set; }
+        public Bar MainMenu { get; set; }
+        public Bar StatusBar { get; set; }
+        public XtraEditors.Repository.RepositoryItemCollection RepositoryItems { get; } = new XtraEditors.Repository.RepositoryItemCollection();
         public DefaultBoolean RightToLeft { get; set; } = DefaultBoolean.Default;
         internal bool IsUpdateLocked => updateLevel > 0;
 

@@ -5,6 +5,9 @@ using System;
 using System.ComponentModel;
 using System.ComponentModel.Design;
 using System.Windows.Forms;
+using DevExpress.XtraBars;
+using DevExpress.XtraBars.Docking;
+using DevExpress.XtraEditors.Repository;
 using DevExpress.XtraPrinting.Preview;
 using DevExpress.XtraReports.UI;
 
@@ -54,30 +57,40 @@ namespace DevExpress.XtraReports.UserDesigner
         }
     }
 
-    public class CommandBarItem : Component
+    /// <summary>A designer command as a bar button: it shows and raises ItemClick like any button.</summary>
+    public class CommandBarItem : BarButtonItem { }
+    public class CommandColorBarItem : CommandBarItem { }
+    public class CommandBarCheckItem : BarCheckItem { }
+    public class BarReportTabButtonsListItem : BarButtonItem { }
+    public class XRBarToolbarsListItem : BarButtonItem { }
+    public class BarDockPanelsListItem : BarButtonItem { }
+    public class XRZoomBarEditItem : BarEditItem { }
+    public class DesignBar : Bar { }
+
+    /// <summary>The designer's bar manager: an ordinary bar manager (bars on the form, items, repository editors).</summary>
+    public class XRDesignBarManager : BarManager
     {
-        public string Caption { get; set; }
-        public bool Enabled { get; set; } = true;
+        public XRDesignBarManager() { }
+        public XRDesignBarManager(IContainer container) : base(container) { }
+        public XRDesignPanel XRDesignPanel { get; set; }
     }
 
-    public class CommandColorBarItem : CommandBarItem { }
-    public class CommandBarCheckItem : CommandBarItem { public bool Checked { get; set; } }
-    public class BarReportTabButtonsListItem : CommandBarItem { }
-    public class XRBarToolbarsListItem : CommandBarItem { }
-    public class BarDockPanelsListItem : CommandBarItem { }
-    public class XRZoomBarEditItem : CommandBarItem { }
-    public class DesignBar : Component { public string BarName { get; set; } public string Text { get; set; } }
-    public class XRDesignBarManager : Component { public XRDesignPanel XRDesignPanel { get; set; } }
-    public class XRDesignDockManager : Component { }
-    public class DesignRepositoryItemComboBox : Component { }
-    public class RecentlyUsedItemsComboBox : Component { }
-    public class DesignControlContainer : Panel { }
-    public class GroupAndSortDockPanel : Panel { }
-    public class ErrorListDockPanel : Panel { }
-    public class ReportExplorerDockPanel : Panel { }
-    public class FieldListDockPanel : Panel { }
-    public class PropertyGridDockPanel : Panel { }
-    public class ReportGalleryDockPanel : Panel { }
+    /// <summary>The designer's dock manager: the root dock panels are added to the form when it is set.</summary>
+    public class XRDesignDockManager : DockManager
+    {
+        public XRDesignDockManager() { }
+        public XRDesignDockManager(IContainer container) : base(container) { }
+    }
+
+    public class DesignRepositoryItemComboBox : RepositoryItemComboBox { }
+    public class RecentlyUsedItemsComboBox : RepositoryItemComboBox { }
+    public class DesignControlContainer : ControlContainer { }
+    public class GroupAndSortDockPanel : DockPanel { }
+    public class ErrorListDockPanel : DockPanel { }
+    public class ReportExplorerDockPanel : DockPanel { }
+    public class FieldListDockPanel : DockPanel { }
+    public class PropertyGridDockPanel : DockPanel { }
+    public class ReportGalleryDockPanel : DockPanel { }
 }
 
 namespace DevExpress.XtraReports.UserDesigner.Native
