@@ -1,9 +1,11 @@
 // Stands in for DevExpress.XtraEditors.LookUpEdit and its repository item: a value picked from the rows of a data source by ValueMember, shown by DisplayMember.
 using System;
 using System.Collections;
+using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.ComponentModel;
 using System.Windows.Forms;
+using DevExpress.Data.Filtering;
 using DevExpress.Utils;
 using DevExpress.XtraEditors.Controls;
 using DevExpress.XtraEditors.Repository;
@@ -148,15 +150,27 @@ namespace DevExpress.XtraEditors
         {
             var filter = new PopupFilterEventArgs { SearchText = Text };
             PopupFilter?.Invoke(this, filter);
-            var list = new ListBox { IntegralHeight = false, RightToLeft = RightToLeft, Font = Font };
+            // The popup lists the rows the handler's criteria keep; typed text (not the shown value's own text)
+            // also narrows them by display text unless the handler suppressed that search.
             var rows = Properties.Rows;
-            foreach (var row in rows) list.Items.Add(Convert.ToString(RepositoryItemLookUpEditBase.FieldValue(row, Properties.DisplayMember)));
-            list.Height = Math.Max(1, Math.Min(rows.Count, Properties.DropDownRows)) * list.ItemHeight + 4;
+            var current = Properties.GetDataSourceRowByKeyValue(EditValue);
+            string typed = filter.SuppressSearchCriteria || string.IsNullOrEmpty(filter.SearchText) || filter.SearchText == Convert.ToString(RepositoryItemLookUpEditBase.FieldValue(current, Properties.DisplayMember)) ? null : filter.SearchText;
+            var shown = new List<int>();
+            for (int i = 0; i < rows.Count; i++)
+            {
+                var row = rows[i];
+                if (filter.Criteria is CriteriaOperator op && !ReferenceEquals(op, null) && !CriteriaEvaluator.Fit(op, f => RepositoryItemLookUpEditBase.FieldValue(row, f))) continue;
+                if (typed != null && Convert.ToString(RepositoryItemLookUpEditBase.FieldValue(row, Properties.DisplayMember)).IndexOf(typed, StringComparison.CurrentCultureIgnoreCase) < 0) continue;
+                shown.Add(i);
+            }
+            var list = new ListBox { IntegralHeight = false, RightToLeft = RightToLeft, Font = Font };
+            foreach (var i in shown) list.Items.Add(Convert.ToString(RepositoryItemLookUpEditBase.FieldValue(rows[i], Properties.DisplayMember)));
+            list.Height = Math.Max(1, Math.Min(shown.Count, Properties.DropDownRows)) * list.ItemHeight + 4;
             if (Properties.PopupWidth > 0) list.Width = Properties.PopupWidth;
-            int current = ItemIndex;
-            list.SelectedIndex = current < list.Items.Count ? current : -1;
-            list.Click += (s, e) => { if (list.SelectedIndex >= 0) { ItemIndex = list.SelectedIndex; ClosePopup(); } };
-            list.KeyDown += (s, e) => { if (e.KeyCode == Keys.Enter && list.SelectedIndex >= 0) { ItemIndex = list.SelectedIndex; ClosePopup(); } };
+            list.SelectedIndex = shown.IndexOf(ItemIndex);
+            void pick() { if (list.SelectedIndex >= 0) { ItemIndex = shown[list.SelectedIndex]; ClosePopup(); } }
+            list.Click += (s, e) => pick();
+            list.KeyDown += (s, e) => { if (e.KeyCode == Keys.Enter) pick(); };
             return list;
         }
     }

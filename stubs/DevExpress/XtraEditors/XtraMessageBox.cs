@@ -1,8 +1,11 @@
 // Stands in for DevExpress.XtraEditors XtraMessageBox, XtraInputBox and XtraDialog: they show a real WinForms message box / input form and return the answer.
+// A box shown from arguments is an XtraForm of its own: Showing hands its form and buttons to the caller before it opens.
 using System;
+using System.Collections.Generic;
 using System.Drawing;
 using System.Windows.Forms;
 using DevExpress.Utils;
+using DevExpress.XtraEditors.Controls;
 
 namespace DevExpress.XtraEditors
 {
@@ -12,13 +15,14 @@ namespace DevExpress.XtraEditors
         public XtraMessageBoxArgs(IWin32Window owner, string text, string caption, DialogResult[] buttons, Icon icon, int defaultButtonIndex)
         { Owner = owner; Text = text; Caption = caption; Buttons = buttons; Icon = icon; DefaultButtonIndex = defaultButtonIndex; }
         public XtraMessageBoxArgs(IWin32Window owner, string text, string caption, DialogResult[] buttons, Icon icon, EventHandler<XtraMessageShowingArgs> showing, int defaultButtonIndex, DefaultBoolean allowHtmlText, object imageOptions)
-            : this(owner, text, caption, buttons, icon, defaultButtonIndex) { AllowHtmlText = allowHtmlText; if (showing != null) Showing += showing; }
+            : this(owner, text, caption, buttons, icon, defaultButtonIndex) { AllowHtmlText = allowHtmlText; if (showing != null) Showing += showing; ImageOptions.Assign(imageOptions as ImageCollectionImageOptions); }
         public IWin32Window Owner { get; set; }
         public string Text { get; set; } = "";
         public string Caption { get; set; } = "";
         public DialogResult[] Buttons { get; set; } = { DialogResult.OK };
         public Icon Icon { get; set; }
-        public Image ImageOptions { get; set; }
+        public ImageCollectionImageOptions ImageOptions { get; } = new ImageCollectionImageOptions();
+        public HorzAlignment ButtonAlignment { get; set; }
         public int DefaultButtonIndex { get; set; }
         public DefaultBoolean AllowHtmlText { get; set; }
         public int Delay { get; set; }
@@ -36,9 +40,95 @@ namespace DevExpress.XtraEditors
 
     public class XtraMessageShowingArgs : EventArgs
     {
-        public Form Form { get; set; }
-        public XtraMessageBoxArgs MessageBoxArgs { get; set; }
-        public object Buttons { get; set; }
+        public XtraMessageShowingArgs(XtraMessageBoxArgs args, XtraMessageBoxForm form) { MessageBoxArgs = args; MessageBoxForm = form; }
+        public XtraMessageBoxArgs MessageBoxArgs { get; }
+        public XtraMessageBoxForm MessageBoxForm { get; }
+        public Form Form => MessageBoxForm;
+        /// <summary>The box's buttons by the answer each gives.</summary>
+        public Dictionary<DialogResult, SimpleButton> Buttons => MessageBoxForm.Buttons;
+    }
+
+    /// <summary>The message box window: icon, content (message text or an input editor) and one button per answer.</summary>
+    public class XtraMessageBoxForm : XtraForm
+    {
+        private readonly XtraMessageBoxArgs args;
+        private Timer autoClose;
+        internal Dictionary<DialogResult, SimpleButton> Buttons { get; } = new Dictionary<DialogResult, SimpleButton>();
+
+        internal XtraMessageBoxForm(XtraMessageBoxArgs args, Control content)
+        {
+            this.args = args;
+            Text = args.Caption ?? "";
+            FormBorderStyle = FormBorderStyle.FixedDialog;
+            StartPosition = FormStartPosition.CenterParent;
+            MinimizeBox = false; MaximizeBox = false; ShowInTaskbar = false;
+            AutoSize = true; AutoSizeMode = AutoSizeMode.GrowAndShrink;
+            if ((args.Owner as Control)?.RightToLeft == RightToLeft.Yes) { RightToLeft = RightToLeft.Yes; RightToLeftLayout = true; }
+            var table = new TableLayoutPanel { AutoSize = true, ColumnCount = 2, RowCount = 2, Padding = new Padding(10), Dock = DockStyle.Fill };
+            var icon = args.Icon?.ToBitmap() ?? args.ImageOptions.Image;
+            if (icon == null && args.ImageOptions.SvgImage != null)
+                icon = Utils.Svg.SvgBitmap.Create(args.ImageOptions.SvgImage).Render(args.ImageOptions.SvgImageSize.IsEmpty ? new Size(32, 32) : args.ImageOptions.SvgImageSize, null);
+            if (icon != null) table.Controls.Add(new PictureBox { Image = icon, SizeMode = PictureBoxSizeMode.AutoSize, Margin = new Padding(0, 0, 10, 0) }, 0, 0);
+            table.Controls.Add(content, 1, 0);
+            var bar = new FlowLayoutPanel { AutoSize = true, WrapContents = false, Margin = new Padding(0, 12, 0, 0) };
+            bar.Anchor = args.ButtonAlignment == HorzAlignment.Center ? AnchorStyles.None : args.ButtonAlignment == HorzAlignment.Near ? AnchorStyles.Left : AnchorStyles.Right;
+            var results = args.Buttons == null || args.Buttons.Length == 0 ? new[] { DialogResult.OK } : args.Buttons;
+            foreach (var r in results)
+            {
+                if (Buttons.ContainsKey(r)) continue;
+                var b = new SimpleButton { Text = ButtonText(r), DialogResult = r, AutoSize = true, MinimumSize = new Size(80, 26) };
+                Buttons[r] = b;
+                bar.Controls.Add(b);
+            }
+            table.Controls.Add(bar, 0, 1);
+            table.SetColumnSpan(bar, 2);
+            Controls.Add(table);
+            var def = Buttons[results[Math.Max(0, Math.Min(args.DefaultButtonIndex, results.Length - 1))]];
+            AcceptButton = def;
+            ActiveControl = content is Label ? (Control)def : content;
+            CancelButton = Buttons.TryGetValue(DialogResult.Cancel, out var cancel) ? cancel : results.Length == 1 ? def : null;
+        }
+
+        private static string ButtonText(DialogResult r)
+        {
+            StringId id; string english;
+            switch (r)
+            {
+                case DialogResult.Cancel: id = StringId.XtraMessageBoxCancelButtonText; english = "Cancel"; break;
+                case DialogResult.Yes: id = StringId.XtraMessageBoxYesButtonText; english = "Yes"; break;
+                case DialogResult.No: id = StringId.XtraMessageBoxNoButtonText; english = "No"; break;
+                case DialogResult.Abort: id = StringId.XtraMessageBoxAbortButtonText; english = "Abort"; break;
+                case DialogResult.Retry: id = StringId.XtraMessageBoxRetryButtonText; english = "Retry"; break;
+                case DialogResult.Ignore: id = StringId.XtraMessageBoxIgnoreButtonText; english = "Ignore"; break;
+                default: id = StringId.XtraMessageBoxOkButtonText; english = "OK"; break;
+            }
+            var text = Localizer.Active.GetLocalizedString(id);
+            return string.IsNullOrEmpty(text) || text == id.ToString() ? english : text;
+        }
+
+        /// <summary>With an auto-close delay the default button answers once the delay has passed.</summary>
+        protected override void OnShown(EventArgs e)
+        {
+            base.OnShown(e);
+            var delay = args.AutoCloseOptions.Delay > 0 ? args.AutoCloseOptions.Delay : args.Delay;
+            if (delay <= 0 || !(AcceptButton is Button def)) return;
+            autoClose = new Timer { Interval = delay };
+            autoClose.Tick += (s, a) => { autoClose.Stop(); DialogResult = def.DialogResult; };
+            autoClose.Start();
+        }
+
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing) autoClose?.Dispose();
+            base.Dispose(disposing);
+        }
+
+        /// <summary>Raises Showing with this box, then shows it modally.</summary>
+        internal DialogResult Run()
+        {
+            args.RaiseShowing(new XtraMessageShowingArgs(args, this));
+            return ShowDialog(args.Owner);
+        }
     }
 
     public static class XtraMessageBox
@@ -70,21 +160,8 @@ namespace DevExpress.XtraEditors
         /// <summary>Shows the message with the buttons the arguments name; maps the pressed button back to its DialogResult.</summary>
         public static DialogResult Show(XtraMessageBoxArgs args)
         {
-            args.RaiseShowing(new XtraMessageShowingArgs { MessageBoxArgs = args });
-            var set = args.Buttons ?? new[] { DialogResult.OK };
-            MessageBoxButtons buttons = MessageBoxButtons.OK;
-            bool has(DialogResult r) => Array.IndexOf(set, r) >= 0;
-            if (has(DialogResult.Abort)) buttons = MessageBoxButtons.AbortRetryIgnore;
-            else if (has(DialogResult.Yes) && has(DialogResult.Cancel)) buttons = MessageBoxButtons.YesNoCancel;
-            else if (has(DialogResult.Yes)) buttons = MessageBoxButtons.YesNo;
-            else if (has(DialogResult.Retry)) buttons = MessageBoxButtons.RetryCancel;
-            else if (has(DialogResult.Cancel)) buttons = MessageBoxButtons.OKCancel;
-            var def = args.DefaultButtonIndex == 1 ? MessageBoxDefaultButton.Button2 : args.DefaultButtonIndex == 2 ? MessageBoxDefaultButton.Button3 : MessageBoxDefaultButton.Button1;
-            var icon = args.Icon == SystemIcons.Error || args.Icon == SystemIcons.Hand ? MessageBoxIcon.Error
-                     : args.Icon == SystemIcons.Warning || args.Icon == SystemIcons.Exclamation ? MessageBoxIcon.Warning
-                     : args.Icon == SystemIcons.Question ? MessageBoxIcon.Question
-                     : args.Icon == SystemIcons.Information || args.Icon == SystemIcons.Asterisk ? MessageBoxIcon.Information : MessageBoxIcon.None;
-            return Show(args.Owner, args.Text, args.Caption, buttons, icon, def);
+            var label = new Label { Text = args.Text ?? "", AutoSize = true, MaximumSize = new Size(480, 0), Margin = new Padding(0, 6, 0, 0) };
+            using (var form = new XtraMessageBoxForm(args, label)) return form.Run();
         }
     }
 
@@ -106,21 +183,33 @@ namespace DevExpress.XtraEditors
             return r == null ? "" : Convert.ToString(r);
         }
 
+        /// <summary>Asks for a value of type T; returns it, or T's default when cancelled or not convertible.</summary>
+        public static T Show<T>(string prompt, string title, T defaultResponse)
+        {
+            var r = Show(new XtraInputBoxArgs { Prompt = prompt, Caption = title, DefaultResponse = defaultResponse });
+            if (r == null || r is DBNull || (r is string t && t.Trim() == "")) return default(T);
+            try { return (T)Convert.ChangeType(r, typeof(T)); } catch (Exception) { return default(T); }
+        }
+
+        /// <summary>Shows the prompt and the editor (a text box when none is given) with OK and Cancel; returns the value entered, or null when cancelled.</summary>
         public static object Show(XtraInputBoxArgs args)
         {
-            using (var form = new Form { Text = args.Caption ?? "", FormBorderStyle = FormBorderStyle.FixedDialog, StartPosition = FormStartPosition.CenterParent, MinimizeBox = false, MaximizeBox = false, ClientSize = new Size(360, 110) })
+            if (args.Buttons == null || args.Buttons.Length < 2 || Array.IndexOf(args.Buttons, DialogResult.OK) < 0) args.Buttons = new[] { DialogResult.OK, DialogResult.Cancel };
+            var panel = new TableLayoutPanel { AutoSize = true, ColumnCount = 1 };
+            panel.Controls.Add(new Label { Text = args.Prompt ?? args.Text ?? "", AutoSize = true, MaximumSize = new Size(480, 0) });
+            Control editor = args.Editor ?? (Control)new TextBox();
+            editor.Width = 340; editor.Dock = DockStyle.Fill;
+            if (args.Editor != null) args.Editor.EditValue = args.DefaultResponse; else editor.Text = Convert.ToString(args.DefaultResponse);
+            panel.Controls.Add(editor);
+            using (var form = new XtraMessageBoxForm(args, panel))
             {
-                if ((args.Owner as Control)?.RightToLeft == RightToLeft.Yes) { form.RightToLeft = RightToLeft.Yes; form.RightToLeftLayout = true; }
-                var label = new Label { Text = args.Prompt ?? args.Text ?? "", Location = new Point(10, 10), Size = new Size(340, 20) };
-                Control editor = args.Editor ?? (Control)new TextBox();
-                editor.Location = new Point(10, 35); editor.Width = 340;
-                if (args.Editor != null) args.Editor.EditValue = args.DefaultResponse; else editor.Text = Convert.ToString(args.DefaultResponse);
-                var ok = new Button { Text = "OK", DialogResult = DialogResult.OK, Location = new Point(190, 72) };
-                var cancel = new Button { Text = "Cancel", DialogResult = DialogResult.Cancel, Location = new Point(275, 72) };
-                form.Controls.AddRange(new Control[] { label, editor, ok, cancel });
-                form.AcceptButton = ok; form.CancelButton = cancel;
-                if (form.ShowDialog(args.Owner) != DialogResult.OK) return null;
-                return args.Editor != null ? args.Editor.EditValue : editor.Text;
+                form.ActiveControl = editor;
+                try
+                {
+                    if (form.Run() != DialogResult.OK) return null;
+                    return args.Editor != null ? args.Editor.EditValue : editor.Text;
+                }
+                finally { panel.Controls.Remove(editor); }
             }
         }
     }

@@ -63,7 +63,7 @@ namespace DevExpress.XtraPrinting
         }
 
         /// <summary>A plain PDF: one PDF page per document page, its lines in Helvetica (Latin-1 only, other letters as '?').</summary>
-        internal static void WritePdf(IList<Page> pages, Stream stream)
+        internal static void WritePdf(IList<Page> pages, Stream stream, PdfDocumentOptions info = null)
         {
             var objects = new List<string>();
             var pageIds = new List<int>();
@@ -81,6 +81,12 @@ namespace DevExpress.XtraPrinting
                 objects.Add($"<< /Type /Page /Parent {pagesId} 0 R /MediaBox [0 0 595 842] /Resources << /Font << /F1 {fontId} 0 R >> >> /Contents {contentId} 0 R >>");
                 pageIds.Add(objects.Count);
             }
+            string infoRef = "";
+            if (info != null)
+            {
+                objects.Add($"<< /Author ({Escape(info.Author)}) /Title ({Escape(info.Title)}) /Subject ({Escape(info.Subject)}) >>");
+                infoRef = $" /Info {objects.Count} 0 R";
+            }
             objects[1] = $"<< /Type /Pages /Kids [{string.Join(" ", pageIds.Select(i => i + " 0 R"))}] /Count {pageIds.Count} >>";
             var enc = Encoding.GetEncoding(28591);
             var offsets = new List<long>();
@@ -91,7 +97,7 @@ namespace DevExpress.XtraPrinting
             long xref = ms.Length;
             W($"xref\n0 {objects.Count + 1}\n0000000000 65535 f \n");
             foreach (var o in offsets) W($"{o:D10} 00000 n \n");
-            W($"trailer\n<< /Size {objects.Count + 1} /Root 1 0 R >>\nstartxref\n{xref}\n%%EOF\n");
+            W($"trailer\n<< /Size {objects.Count + 1} /Root 1 0 R{infoRef} >>\nstartxref\n{xref}\n%%EOF\n");
             ms.Position = 0;
             ms.CopyTo(stream);
         }

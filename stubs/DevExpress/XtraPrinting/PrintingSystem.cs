@@ -37,7 +37,14 @@ namespace DevExpress.XtraPrinting
     public class PrintPreviewOptions { public string DefaultFileName { get; set; } = "Document"; }
     public class ExportOptions { public PrintPreviewOptions PrintPreview { get; } = new PrintPreviewOptions(); }
     public class ExportOptionsBase { }
-    public class PdfExportOptions : ExportOptionsBase { }
+    public class PdfDocumentOptions
+    {
+        public string Author { get; set; } = "";
+        public string Title { get; set; } = "";
+        public string Subject { get; set; } = "";
+    }
+    /// <summary>The document information written into the PDF's Info entry.</summary>
+    public class PdfExportOptions : ExportOptionsBase { public PdfDocumentOptions DocumentOptions { get; } = new PdfDocumentOptions(); }
     public class XlsxExportOptions : ExportOptionsBase
     {
         public TextExportMode TextExportMode { get; set; }
@@ -95,7 +102,7 @@ namespace DevExpress.XtraPrinting
         public void ExportToPdf(string path) => ExportToPdf(path, null);
         public void ExportToPdf(string path, PdfExportOptions options) { using (var fs = File.Create(path)) ExportToPdf(fs, options); }
         public void ExportToPdf(Stream stream) => ExportToPdf(stream, null);
-        public void ExportToPdf(Stream stream, PdfExportOptions options) => PlainExport.WritePdf(Pages, stream);
+        public void ExportToPdf(Stream stream, PdfExportOptions options) => PlainExport.WritePdf(Pages, stream, options?.DocumentOptions);
         public void ExportToXlsx(string path) => ExportToXlsx(path, null);
         public void ExportToXlsx(string path, XlsxExportOptions options) { using (var fs = File.Create(path)) ExportToXlsx(fs, options); }
         public void ExportToXlsx(Stream stream) => ExportToXlsx(stream, null);

@@ -77,6 +77,8 @@ namespace DevExpress.XtraEditors.Controls
         public string SearchText { get; set; }
         public object Criteria { get; set; }
         public bool Handled { get; set; }
+        /// <summary>True: only Criteria filters the popup, the typed text does not.</summary>
+        public bool SuppressSearchCriteria { get; set; }
     }
     public delegate void PopupFilterEventHandler(object sender, PopupFilterEventArgs e);
 
