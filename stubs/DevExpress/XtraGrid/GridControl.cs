@@ -373,6 +373,20 @@ namespace DevExpress.XtraGrid
                     e.Handled = ia.Handled;
                     return;
                 }
+                if (e.RowIndex == -1 && e.ColumnIndex >= 0 && mainView is GridView gh && gh.HasCustomDrawColumnHeader && ColumnAt(e.ColumnIndex) is GridColumn hc)
+                {
+                    // The handler may draw the header itself (Handled) or change the caption that is drawn.
+                    var ha = new ColumnHeaderCustomDrawEventArgs(e.Graphics, e.CellBounds, new AppearanceObject { Font = e.CellStyle.Font, ForeColor = e.CellStyle.ForeColor }, hc);
+                    gh.RaiseCustomDrawColumnHeader(ha);
+                    if (!ha.Handled && ha.Info.Caption != Convert.ToString(e.FormattedValue))
+                    {
+                        e.PaintBackground(e.CellBounds, true);
+                        TextRenderer.DrawText(e.Graphics, ha.Info.Caption, e.CellStyle.Font, e.CellBounds, e.CellStyle.ForeColor, TextFormatFlags.HorizontalCenter | TextFormatFlags.VerticalCenter);
+                        ha.Handled = true;
+                    }
+                    e.Handled = ha.Handled;
+                    return;
+                }
                 if (!(mainView is GridView gv) || !gv.HasCustomDrawCell || e.RowIndex < 0 || e.RowIndex >= gv.RowCount) return;
                 var c = ColumnAt(e.ColumnIndex);
                 if (c == null) return;

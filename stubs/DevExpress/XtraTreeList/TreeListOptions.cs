@@ -97,9 +97,8 @@ namespace DevExpress.XtraTreeList
         public bool AllowColumnResizing { get; set; } = true;
     }
 
-    public class TreeListOptionsLayout
+    public class TreeListOptionsLayout : OptionsLayoutBase
     {
-        public string LayoutVersion { get; set; } = "";
     }
 
     public class TreeListAppearanceCollection

@@ -3,6 +3,7 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.ComponentModel;
+using System.Linq;
 using DevExpress.XtraGrid.Views.Base;
 
 namespace DevExpress.XtraGrid.Columns
@@ -65,6 +66,12 @@ namespace DevExpress.XtraGrid.Columns
         int sortIndex = -1;
         public int GroupIndex { get => groupIndex; set { groupIndex = value; view?.OnDataChanged(); } }
         int groupIndex = -1;
+        public string FieldNameSortGroup { get => fieldNameSortGroup; set { fieldNameSortGroup = value ?? ""; view?.OnDataChanged(); } }
+        string fieldNameSortGroup = "";
+        /// <summary>Format of the group row text ({0} caption, {1} value text, {2} summary).</summary>
+        public DevExpress.Utils.FormatInfo GroupFormat { get; } = new DevExpress.Utils.FormatInfo();
+        /// <summary>Groups the view by this column, after the columns already grouped.</summary>
+        public void Group() { if (groupIndex < 0) GroupIndex = view == null ? 0 : view.Columns.Cast<GridColumn>().Count(c => c.GroupIndex >= 0); }
 
         public string GetCaption() => string.IsNullOrEmpty(caption) ? SplitName(FieldName) : caption;
         static string SplitName(string field)

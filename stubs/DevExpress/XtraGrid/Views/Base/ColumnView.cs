@@ -164,7 +164,7 @@ namespace DevExpress.XtraGrid.Views.Base
             if (sortCols.Count > 0)
             {
                 // Keys are read once per row; equal keys keep the source order.
-                var keys = result.ToDictionary(li => li, li => sortCols.Select(c => GetListValue(li, list[li], c)).ToArray());
+                var keys = result.ToDictionary(li => li, li => sortCols.Select(c => SortValue(li, c)).ToArray());
                 result.Sort((a, b) => CompareKeys(keys[a], keys[b], sortCols, a, b));
             }
             return result;
@@ -196,6 +196,9 @@ namespace DevExpress.XtraGrid.Views.Base
         List<GridColumn> SortColumns() => Columns.Cast<GridColumn>().Where(c => c.GroupIndex >= 0).OrderBy(c => c.GroupIndex)
             .Concat(Columns.Cast<GridColumn>().Where(c => c.GroupIndex < 0 && c.SortOrder != ColumnSortOrder.None).OrderBy(c => c.SortIndex)).ToList();
 
+        /// <summary>A grouped column with FieldNameSortGroup orders its groups by that field's value.</summary>
+        object SortValue(int li, GridColumn c) => c.GroupIndex >= 0 && !string.IsNullOrEmpty(c.FieldNameSortGroup) ? GetListValue(li, list[li], c.FieldNameSortGroup) : GetListValue(li, list[li], c);
+
         static int CompareKeys(object[] a, object[] b, List<GridColumn> sortCols, int ia, int ib)
         {
             for (int k = 0; k < sortCols.Count; k++)
@@ -212,7 +215,7 @@ namespace DevExpress.XtraGrid.Views.Base
             var filters = RowFilters();
             string find = (findFilterText ?? "").Trim();
             var sortCols = SortColumns();
-            object[] Key(int li) => sortCols.Select(c => GetListValue(li, list[li], c)).ToArray();
+            object[] Key(int li) => sortCols.Select(c => SortValue(li, c)).ToArray();
             foreach (int li in changedItems)
             {
                 int pos = rows.IndexOf(li);

@@ -90,6 +90,8 @@ namespace DevExpress.XtraGrid.Views.Grid
         internal override void OnColumnAdded(GridColumn column) { base.OnColumnAdded(column); ColumnChanged?.Invoke(this, EventArgs.Empty); }
         internal bool HasCustomDrawCell => CustomDrawCell != null;
         internal bool HasCustomDrawRowIndicator => CustomDrawRowIndicator != null;
+        internal bool HasCustomDrawColumnHeader => CustomDrawColumnHeader != null;
+        internal void RaiseCustomDrawColumnHeader(ColumnHeaderCustomDrawEventArgs e) => CustomDrawColumnHeader?.Invoke(this, e);
         internal void RaiseCustomDrawRowIndicator(RowIndicatorCustomDrawEventArgs e) => CustomDrawRowIndicator?.Invoke(this, e);
         internal void RaiseCustomDrawCell(RowCellCustomDrawEventArgs e) => CustomDrawCell?.Invoke(this, e);
 
@@ -343,10 +345,9 @@ namespace DevExpress.XtraGrid.Views.Grid
         public bool EnableDetailToolTip { get; set; }
     }
 
-    public class GridOptionsLayout
+    public class GridOptionsLayout : DevExpress.Utils.OptionsLayoutBase
     {
         public bool StoreVisualOptions { get; set; } = true;
-        public string LayoutVersion { get; set; } = "";
         public OptionsColumnLayout Columns { get; } = new OptionsColumnLayout();
     }
     public class OptionsColumnLayout
