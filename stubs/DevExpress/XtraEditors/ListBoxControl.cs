@@ -56,6 +56,22 @@ namespace DevExpress.XtraEditors.Controls
         public int Index { get; }
         public DrawItemState State { get; }
         public bool Handled { get; set; }
+
+        internal DrawItemEventArgs Source;
+        internal string Text = "";
+        internal bool RightToLeft, Drawn;
+        /// <summary>Paints the item's background (the selection colour when selected).</summary>
+        public void DrawItemBackground() { Source?.DrawBackground(); }
+        /// <summary>Paints the item as the list would: background, text, focus frame.</summary>
+        public void DefaultDraw()
+        {
+            if (Source == null) return;
+            Source.DrawBackground();
+            var flags = TextFormatFlags.VerticalCenter | TextFormatFlags.EndEllipsis | (RightToLeft ? TextFormatFlags.Right | TextFormatFlags.RightToLeft : TextFormatFlags.Left);
+            TextRenderer.DrawText(Graphics, Text, Source.Font, Bounds, Source.ForeColor, flags);
+            Source.DrawFocusRectangle();
+            Drawn = true;
+        }
     }
     public delegate void ListBoxDrawItemEventHandler(object sender, ListBoxDrawItemEventArgs e);
 }
@@ -72,7 +88,13 @@ namespace DevExpress.XtraEditors
         public bool HighlightedItemStyle { get; set; }
         public int ItemCount => Items.Count;
         public bool AllowHtmlDraw { get; set; }
-        public event ListBoxDrawItemEventHandler DrawItem;
+        private ListBoxDrawItemEventHandler drawItem;
+        /// <summary>Handlers draw the items: the list turns owner-drawn while any is attached.</summary>
+        public event ListBoxDrawItemEventHandler DrawItem
+        {
+            add { drawItem += value; DrawMode = DrawMode.OwnerDrawFixed; }
+            remove { drawItem -= value; if (drawItem == null) DrawMode = DrawMode.Normal; }
+        }
         public object GetItem(int index) => index >= 0 && index < Items.Count ? Items[index] : null;
         public string GetItemText(int index) => GetItemText(GetItem(index));
         public object GetItemValue(int index) { var i = GetItem(index); return i is ListBoxItem li ? li.Value : i; }
@@ -80,9 +102,11 @@ namespace DevExpress.XtraEditors
         public void EndInit() { if (Appearance.Options.UseFont) Font = Appearance.Font; }
         protected override void OnDrawItem(DrawItemEventArgs e)
         {
-            var args = new ListBoxDrawItemEventArgs(e.Graphics, Appearance, e.Bounds, GetItem(e.Index), e.Index, e.State);
-            DrawItem?.Invoke(this, args);
-            if (!args.Handled) base.OnDrawItem(e);
+            var args = new ListBoxDrawItemEventArgs(e.Graphics, Appearance, e.Bounds, GetItem(e.Index), e.Index, e.State)
+            { Source = e, Text = GetItemText(e.Index), RightToLeft = RightToLeft == RightToLeft.Yes };
+            drawItem?.Invoke(this, args);
+            if (!args.Handled && !args.Drawn && e.Index >= 0) args.DefaultDraw();
+            base.OnDrawItem(e);
         }
     }
 

@@ -69,6 +69,10 @@ namespace DevExpress.XtraPrinting
         public XtraPageSettings PageSettings { get; } = new XtraPageSettings();
         public bool ShowMarginsWarning { get; set; } = true;
         public bool ShowPrintStatusDialog { get; set; } = true;
+        /// <summary>The handlers the preview's commands go to while they are added.</summary>
+        internal List<ICommandHandler> CommandHandlers { get; } = new List<ICommandHandler>();
+        public void AddCommandHandler(ICommandHandler handler) { if (handler != null && !CommandHandlers.Contains(handler)) CommandHandlers.Add(handler); }
+        public void RemoveCommandHandler(ICommandHandler handler) { CommandHandlers.Remove(handler); }
         public event EventHandler AfterBuildPages;
         public event EventHandler<ExceptionEventArgs> CreateDocumentException;
 

@@ -51,15 +51,21 @@ namespace DevExpress.XtraEditors.Controls
     }
     public delegate void ClosedEventHandler(object sender, ClosedEventArgs e);
 
-    public class InvalidValueExceptionEventArgs : EventArgs
+    /// <summary>An editor error: its text and what the editor does about it.</summary>
+    public class ExceptionEventArgs : EventArgs
     {
-        public InvalidValueExceptionEventArgs(string errorText, Exception exception, object value) { ErrorText = errorText; Exception = exception; Value = value; }
+        public ExceptionEventArgs(string errorText, Exception exception) { ErrorText = errorText; Exception = exception; }
         public string ErrorText { get; set; }
         public Exception Exception { get; }
-        public object Value { get; }
         public ExceptionMode ExceptionMode { get; set; }
         public string WindowCaption { get; set; }
         public string WindowText { get; set; }
+    }
+
+    public class InvalidValueExceptionEventArgs : ExceptionEventArgs
+    {
+        public InvalidValueExceptionEventArgs(string errorText, Exception exception, object value) : base(errorText, exception) { Value = value; }
+        public object Value { get; }
     }
     public delegate void InvalidValueExceptionEventHandler(object sender, InvalidValueExceptionEventArgs e);
 
