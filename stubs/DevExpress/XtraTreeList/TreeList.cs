@@ -311,15 +311,40 @@ namespace DevExpress.XtraTreeList
 
         // ---- editing stand-ins ----
         public object ActiveEditor => null;
-        public bool IsAutoFilterNode(TreeListNode node) => false;
-        public void ShowEditor() { var e = new CancelEventArgs(); ShowingEditor?.Invoke(this, e); }
+        TreeListNode autoFilterNode;
+        /// <summary>The auto filter row's node: it holds no data; editing it types into the filter box above the tree.</summary>
+        internal TreeListNode AutoFilterNode => autoFilterNode ?? (autoFilterNode = new TreeListNode(this, null, -1));
+        public bool IsAutoFilterNode(TreeListNode node) => node != null && node == autoFilterNode;
+        public void ShowEditor()
+        {
+            var e = new CancelEventArgs();
+            ShowingEditor?.Invoke(this, e);
+            if (!e.Cancel && IsAutoFilterNode(focused)) { findShown = true; findBox.Visible = true; findBox.Focus(); }
+        }
         public void CloseEditor() { }
         public void PostEditor() { }
         bool findShown;
         public void HideFindPanel() { findShown = false; findBox.Visible = OptionsFind.AlwaysVisible; ApplyFindFilter(""); }
         public void ShowFindPanel() { findShown = true; findBox.Visible = true; }
-        public void ShowCustomization() { }
-        public Form CustomizationForm => null;
+        /// <summary>Opens a window listing the columns; ticking one shows it, unticking hides it.</summary>
+        public void ShowCustomization()
+        {
+            if (CustomizationForm != null) { CustomizationForm.Activate(); return; }
+            var form = new DevExpress.XtraEditors.XtraForm { Text = "Customization", FormBorderStyle = FormBorderStyle.SizableToolWindow, StartPosition = FormStartPosition.CenterParent, ClientSize = new Size(220, 260), RightToLeft = RightToLeft };
+            var list = new CheckedListBox { Dock = DockStyle.Fill, CheckOnClick = true };
+            var cols = Columns.Cast<TreeListColumn>().Where(c => c.OptionsColumn.ShowInCustomizationForm).ToList();
+            foreach (var c in cols) list.Items.Add(c.GetCaption(), c.Visible);
+            list.ItemCheck += (s, e) => cols[e.Index].Visible = e.NewValue == CheckState.Checked;
+            form.Controls.Add(list);
+            form.FormClosed += (s, e) => CustomizationForm = null;
+            CustomizationForm = form;
+            ShowCustomizationForm?.Invoke(this, EventArgs.Empty);
+            form.Show(FindForm());
+        }
+        public Form CustomizationForm { get; private set; }
+        public event EventHandler ShowCustomizationForm;
+        /// <summary>The column whose text leads each node (the one that shows the tree lines).</summary>
+        public TreeListColumn HierarchyColumn { get; set; }
 
         // ---- filtering ----
         public CriteriaOperator ActiveFilterCriteria
@@ -390,7 +415,7 @@ namespace DevExpress.XtraTreeList
             AllNodes().Where(n => n.FilterVisible && n.Visible).Select(n => new string(' ', n.Level * 2) + NodeText(n))));
 
         // ---- showing ----
-        string NodeText(TreeListNode n) => string.Join("  ", Columns.Cast<TreeListColumn>().Where(c => c.Visible).OrderBy(c => c.VisibleIndex).Select(c => GetNodeDisplayText(n, c)));
+        string NodeText(TreeListNode n) => string.Join("  ", Columns.Cast<TreeListColumn>().Where(c => c.Visible).OrderBy(c => c == HierarchyColumn ? -1 : c.VisibleIndex).Select(c => GetNodeDisplayText(n, c)));
 
         bool refreshPending;
         /// <summary>Shows the nodes once the current burst of changes is over.</summary>

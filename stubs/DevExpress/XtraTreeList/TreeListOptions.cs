@@ -14,7 +14,7 @@ namespace DevExpress.XtraTreeList
     public enum DrawFocusRectStyle { None, CellFocus, RowFocus, RowFullFocus }
     public enum FindMode { Default, Always, FindClick }
     public enum FilterMode { Default, Standard, Smart, Extended, ParentBranch, EntireBranch, Matches }
-    public enum ShowFilterPanelMode { Default, ShowAlways, Never }
+    public enum AutoFilterCondition { Default, Like, Equals, Contains, BeginsWith, EndsWith }
     public enum HitInfoType { None, Cell, Row, Column, ColumnEdge, Button, StateImage, SelectImage, NodeCheckBox, RowIndicator, Empty, VScrollBar, HScrollBar, FilterPanel, AutoFilterRow }
 
     public class TreeListOptionsView
@@ -30,7 +30,7 @@ namespace DevExpress.XtraTreeList
         public bool EnableAppearanceEvenRow { get; set; }
         public bool EnableAppearanceOddRow { get; set; }
         public DrawFocusRectStyle FocusRectStyle { get; set; }
-        public ShowFilterPanelMode ShowFilterPanelMode { get; set; }
+        public DevExpress.XtraGrid.Views.Base.ShowFilterPanelMode ShowFilterPanelMode { get; set; }
         public DevExpress.XtraEditors.Controls.CheckBoxStyle CheckBoxStyle { get; set; }
     }
 

@@ -65,12 +65,15 @@ namespace DevExpress.XtraTreeList.Columns
         public bool Printable { get; set; } = true;
         public bool AllowIncrementalSearch { get; set; } = true;
         public bool AllowMoveToCustomizationForm { get; set; } = true;
+        public bool ShowInExpressionEditor { get; set; } = true;
     }
 
     public class TreeListOptionsColumnFilter
     {
         public bool AllowFilter { get; set; } = true;
         public bool AllowAutoFilter { get; set; } = true;
+        /// <summary>How the auto filter row compares a column's text.</summary>
+        public AutoFilterCondition AutoFilterCondition { get; set; }
     }
 
     public class TreeListColumnCollection : CollectionBase, IEnumerable<TreeListColumn>

@@ -85,6 +85,7 @@ namespace DevExpress.XtraTreeList.Nodes
         public TreeListNode this[int index] => items[index];
         public TreeListNode FirstNode => items.Count > 0 ? items[0] : null;
         public TreeListNode LastNode => items.Count > 0 ? items[items.Count - 1] : null;
+        public TreeListNode AutoFilterNode => treeList.AutoFilterNode;
         public int IndexOf(TreeListNode node) => items.IndexOf(node);
         public bool Contains(TreeListNode node) => items.Contains(node);
         public TreeListNode Add(object[] values) => treeList.AppendNode(values, ParentNode);
