@@ -46,7 +46,21 @@ namespace DevExpress.XtraPrinting
         public float BorderWidth { get; set; }
         public PaddingInfo Padding { get; set; } = new PaddingInfo();
         public string Text { get; set; }
+        public object Tag { get; set; }
         internal override string PlainText => Text;
+    }
+
+    /// <summary>A brick holding other bricks placed inside its own rectangle.</summary>
+    public class PanelBrick : VisualBrick
+    {
+        public List<Brick> Bricks { get; } = new List<Brick>();
+        public bool RightToLeftLayout { get; set; }
+    }
+
+    /// <summary>A group of bricks (a printed grid keeps its cells in one).</summary>
+    public class CompositeBrick : Brick
+    {
+        public List<Brick> InnerBricks { get; } = new List<Brick>();
     }
 
     public class TextBrick : VisualBrick
@@ -64,7 +78,12 @@ namespace DevExpress.XtraPrinting
         public bool DisposeImage { get; set; }
     }
 
-    public class PageInfoBrick : TextBrick { }
+    public enum BrickAlignment { None, Near, Center, Far }
+
+    public class PageInfoBrick : TextBrick
+    {
+        public BrickAlignment Alignment { get; set; }
+    }
 
     /// <summary>Collects the bricks drawn in one area.</summary>
     public class BrickGraphics
@@ -122,10 +141,22 @@ namespace DevExpress.XtraPrinting
         /// <summary>The bricks as lines: bricks that start at one height make one line.</summary>
         internal IEnumerable<string> Lines(bool rightToLeft)
         {
-            foreach (var row in Bricks.Where(b => !string.IsNullOrEmpty(b.PlainText)).GroupBy(b => (int)Math.Round(b.Rect.Top)).OrderBy(g => g.Key))
+            foreach (var row in Flatten(Bricks, PointF.Empty).Where(b => !string.IsNullOrEmpty(b.Text)).GroupBy(b => (int)Math.Round(b.Rect.Top)).OrderBy(g => g.Key))
             {
                 var ordered = rightToLeft ? row.OrderByDescending(b => b.Rect.Left) : row.OrderBy(b => b.Rect.Left);
-                yield return string.Join(" | ", ordered.Select(b => b.PlainText));
+                yield return string.Join(" | ", ordered.Select(b => b.Text));
+            }
+        }
+
+        /// <summary>The text bricks with their place on the page: a panel's bricks lie inside the panel.</summary>
+        static IEnumerable<(RectangleF Rect, string Text)> Flatten(IEnumerable<Brick> bricks, PointF origin)
+        {
+            foreach (var b in bricks)
+            {
+                var r = new RectangleF(b.Rect.X + origin.X, b.Rect.Y + origin.Y, b.Rect.Width, b.Rect.Height);
+                IEnumerable<Brick> inner = b is PanelBrick p ? p.Bricks : b is CompositeBrick c ? c.InnerBricks : null;
+                if (inner != null) { foreach (var x in Flatten(inner, r.Location)) yield return x; }
+                else yield return (r, b.PlainText);
             }
         }
     }
@@ -136,6 +167,8 @@ namespace DevExpress.XtraPrinting
     {
         public CreateAreaEventArgs(BrickGraphics graph) { Graph = graph; }
         public BrickGraphics Graph { get; }
+        /// <summary>The area's bounds on the page: the printable width and height.</summary>
+        public RectangleF PageBounds => new RectangleF(PointF.Empty, Graph.ClientPageSize);
     }
 
     public class PageHeaderArea
