@@ -446,16 +446,20 @@ namespace DevExpress.Spreadsheet
     }
 }
 
-namespace DevExpress.Spreadsheet.Charts
+namespace DevExpress.Spreadsheet
 {
-    public enum ChartType { ColumnClustered, BarClustered, Line, LineMarker, Pie, Area }
-    public enum LegendPosition { Bottom, Top, Left, Right }
-
+    /// <summary>A picture or chart placed over the cells: it spans from its top-left to its bottom-right cell.</summary>
     public class FloatingObject
     {
         public CellRange TopLeftCell { get; set; }
         public CellRange BottomRightCell { get; set; }
     }
+}
+
+namespace DevExpress.Spreadsheet.Charts
+{
+    public enum ChartType { ColumnClustered, BarClustered, Line, LineMarker, Pie, Area }
+    public enum LegendPosition { Bottom, Top, Left, Right }
 
     public class ChartTitle
     {

@@ -79,7 +79,7 @@ namespace DevExpress.XtraReports.UI
 
     public class XRBindingCollection : Collection<XRBinding> { }
 
-    public class Formatting
+    public class RuleFormatting
     {
         public Color BackColor { get; set; } = Color.Empty;
         public Color ForeColor { get; set; } = Color.Empty;
@@ -92,7 +92,7 @@ namespace DevExpress.XtraReports.UI
         public string Condition { get; set; }
         public string DataMember { get; set; }
         public object DataSource { get; set; }
-        public Formatting Formatting { get; } = new Formatting();
+        public RuleFormatting Formatting { get; } = new RuleFormatting();
     }
 
     public class FormattingRuleCollection : Collection<FormattingRule>
