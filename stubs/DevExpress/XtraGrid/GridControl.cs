@@ -288,6 +288,9 @@ namespace DevExpress.XtraGrid
         }
         internal int NewItemRowIndex => hasNewItemRow ? View?.RowCount ?? -1 : -1;
         internal int ColumnHeaderHeight => grid.ColumnHeadersVisible ? grid.ColumnHeadersHeight : 0;
+        /// <summary>The column header band across the grid, and the width its shown columns take.</summary>
+        internal Rectangle GetColumnPanel() { var r = grid.DisplayRectangle; return new Rectangle(r.Left, r.Top, r.Width, ColumnHeaderHeight); }
+        internal int ColumnPanelWidth => grid.Columns.Cast<DataGridViewColumn>().Where(c => c.Visible).Sum(c => c.Width);
         internal Rectangle GetRowsArea()
         {
             var r = grid.DisplayRectangle;

@@ -2,6 +2,7 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
+using System.ComponentModel;
 using DevExpress.Data;
 using DevExpress.XtraGrid.Columns;
 using DevExpress.XtraGrid.Views.Base;
@@ -71,9 +72,14 @@ namespace DevExpress.XtraGrid
         public GridSummaryItemCollection() { }
         internal GridSummaryItemCollection(ColumnView view) { this.view = view; }
         public GridSummaryItem this[int index] => (GridSummaryItem)InnerList[index];
-        public virtual GridSummaryItem Add(GridSummaryItem item) { item.view = view; InnerList.Add(item); view?.LayoutChanged(); return item; }
+        public virtual GridSummaryItem Add(GridSummaryItem item) { item.view = view; InnerList.Add(item); view?.LayoutChanged(); RaiseChanged(CollectionChangeAction.Add, item); return item; }
         public void AddRange(GridSummaryItem[] items) { foreach (var i in items) Add(i); }
-        public void Remove(GridSummaryItem item) => InnerList.Remove(item);
+        public void Remove(GridSummaryItem item) { if (!InnerList.Contains(item)) return; InnerList.Remove(item); RaiseChanged(CollectionChangeAction.Remove, item); }
+        /// <summary>Raised when an item is added or removed, or the collection is cleared.</summary>
+        public event CollectionChangeEventHandler CollectionChanged;
+        protected void RaiseChanged(CollectionChangeAction action, object item) => CollectionChanged?.Invoke(this, new CollectionChangeEventArgs(action, item));
+        protected override void OnRemoveComplete(int index, object value) => RaiseChanged(CollectionChangeAction.Remove, value);
+        protected override void OnClearComplete() => RaiseChanged(CollectionChangeAction.Refresh, null);
         public bool Contains(GridSummaryItem item) => InnerList.Contains(item);
         public int IndexOf(GridSummaryItem item) => InnerList.IndexOf(item);
     }
@@ -83,7 +89,7 @@ namespace DevExpress.XtraGrid
         readonly GridColumn column;
         public GridColumnSummaryItemCollection(GridColumn column) { this.column = column; }
         public new GridColumnSummaryItem this[int index] => (GridColumnSummaryItem)InnerList[index];
-        public override GridSummaryItem Add(GridSummaryItem item) { item.owner = column; InnerList.Add(item); column.View?.LayoutChanged(); return item; }
+        public override GridSummaryItem Add(GridSummaryItem item) { item.owner = column; InnerList.Add(item); column.View?.LayoutChanged(); RaiseChanged(CollectionChangeAction.Add, item); return item; }
         public GridColumnSummaryItem Add(SummaryItemType summaryType, string fieldName, string displayFormat) => (GridColumnSummaryItem)Add(new GridColumnSummaryItem(summaryType, fieldName, displayFormat));
         public GridColumnSummaryItem Add(SummaryItemType summaryType, string fieldName) => Add(summaryType, fieldName, "");
         public GridColumnSummaryItem Add(SummaryItemType summaryType) => Add(summaryType, column.FieldName, "");

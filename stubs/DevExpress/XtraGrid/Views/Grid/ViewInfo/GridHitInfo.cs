@@ -43,7 +43,8 @@ namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
             if (colBounds.IsEmpty) return null;
             return new GridCellInfo(row.RowHandle, column, new Rectangle(colBounds.Left, row.Bounds.Top, colBounds.Width, row.Bounds.Height));
         }
-        public GridViewRects ViewRects => new GridViewRects(view.GridControl?.GetRowsArea() ?? Rectangle.Empty, Bounds);
+        public GridViewRects ViewRects => new GridViewRects(view.GridControl?.GetRowsArea() ?? Rectangle.Empty, Bounds)
+        { ColumnPanel = view.GridControl?.GetColumnPanel() ?? Rectangle.Empty, ColumnPanelWidth = view.GridControl?.ColumnPanelWidth ?? 0 };
         public int ColumnRowHeight => view.GridControl?.ColumnHeaderHeight ?? 0;
     }
 
@@ -69,6 +70,8 @@ namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
         internal GridViewRects(Rectangle rows, Rectangle client) { Rows = rows; Client = client; }
         public Rectangle Rows { get; }
         public Rectangle Client { get; }
+        public Rectangle ColumnPanel { get; internal set; }
+        public int ColumnPanelWidth { get; internal set; }
     }
 
     public class GridColumnsInfo
