@@ -11,6 +11,11 @@ namespace DevExpress.Data
 
     static class UnboundTypes
     {
+        internal static UnboundColumnType FromType(Type t) =>
+            t == typeof(int) || t == typeof(long) || t == typeof(short) ? UnboundColumnType.Integer
+            : t == typeof(decimal) || t == typeof(double) || t == typeof(float) ? UnboundColumnType.Decimal
+            : t == typeof(DateTime) ? UnboundColumnType.DateTime : t == typeof(string) ? UnboundColumnType.String
+            : t == typeof(bool) ? UnboundColumnType.Boolean : UnboundColumnType.Object;
         internal static Type ToType(UnboundColumnType t)
         {
             switch (t)

@@ -22,7 +22,7 @@ namespace DevExpress.Export
         internal static void Export(BaseView view, string path, ExportFormat format)
         {
             if (!(view is ColumnView cv)) throw new NotSupportedException("Only column views export their rows");
-            var cols = cv.VisibleColumnsList.Where(c => c.OptionsColumn.Printable).ToList();
+            var cols = cv.VisibleColumnsList.Where(c => c.OptionsColumn.Printable != DevExpress.Utils.DefaultBoolean.False).ToList();
             var header = cols.Select(c => c.GetCaption()).ToList();
             var rows = Enumerable.Range(0, cv.RowCount).Select(h => cols.Select(c => cv.GetRowCellValue(h, c)).ToList()).ToList();
             var texts = Enumerable.Range(0, cv.RowCount).Select(h => cols.Select(c => cv.GetRowCellDisplayText(h, c)).ToList()).ToList();

@@ -150,14 +150,14 @@ namespace DevExpress.XtraEditors.Repository
     {
         public PictureSizeMode SizeMode { get; set; }
         public bool ShowMenu { get; set; } = true;
-        public bool ShowEditMenuItem { get; set; }
-        public bool ShowZoomSubMenu { get; set; }
+        public DevExpress.Utils.DefaultBoolean ShowEditMenuItem { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
+        public DevExpress.Utils.DefaultBoolean ShowZoomSubMenu { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public bool ShowCameraMenuItem { get; set; }
         public bool ShowScrollBars { get; set; }
-        public bool AllowZoom { get; set; }
-        public bool AllowScrollOnMouseWheel { get; set; }
+        public DevExpress.Utils.DefaultBoolean AllowZoom { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
+        public DevExpress.Utils.DefaultBoolean AllowScrollOnMouseWheel { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public bool AllowScrollViaMouseDrag { get; set; }
-        public bool AllowAnimationOnValueChanged { get; set; }
+        public DevExpress.Utils.DefaultBoolean AllowAnimationOnValueChanged { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public int ZoomPercent { get; set; } = 100;
         public string NullText { get; set; } = "";
         public PictureStoreMode PictureStoreMode { get; set; }

@@ -175,7 +175,7 @@ namespace DevExpress.XtraGrid
                 findBox.Visible = cv.OptionsFind.AlwaysVisible || (gv?.IsFindPanelVisible ?? false);
                 filterRow.Visible = gv != null && gv.OptionsView.ShowAutoFilterRow;
                 if (filterRow.Visible) LayoutFilterRow();
-                bool allowAdd = gv != null && gv.OptionsView.NewItemRowPosition != NewItemRowPosition.None && editable && cv.OptionsBehavior.AllowAddRows;
+                bool allowAdd = gv != null && gv.OptionsView.NewItemRowPosition != NewItemRowPosition.None && editable && cv.OptionsBehavior.AllowAddRows != DefaultBoolean.False;
                 hasNewItemRow = allowAdd;
                 int count = cv.RowCount + (allowAdd ? 1 : 0);
                 if (grid.RowCount != count)
@@ -460,7 +460,7 @@ namespace DevExpress.XtraGrid
             grid.ColumnHeaderMouseClick += (s, e) =>
             {
                 var c = ColumnAt(e.ColumnIndex);
-                if (e.Button != MouseButtons.Left || c == null || !c.OptionsColumn.AllowSort || (mainView is GridView g && !g.OptionsCustomization.AllowSort)) return;
+                if (e.Button != MouseButtons.Left || c == null || c.OptionsColumn.AllowSort == DefaultBoolean.False || (mainView is GridView g && !g.OptionsCustomization.AllowSort)) return;
                 var cv = View;
                 cv.BeginUpdate();
                 var next = c.SortOrder == DevExpress.Data.ColumnSortOrder.Ascending ? DevExpress.Data.ColumnSortOrder.Descending : DevExpress.Data.ColumnSortOrder.Ascending;
@@ -550,7 +550,7 @@ namespace DevExpress.XtraGrid
             if (!e.Handled) OnKeyDown(e);
             var cv = View;
             if (e.Handled || cv == null) return;
-            if (e.KeyCode == Keys.Delete && e.Control && cv.OptionsBehavior.AllowDeleteRows && cv.OptionsBehavior.Editable && !cv.OptionsBehavior.ReadOnly)
+            if (e.KeyCode == Keys.Delete && e.Control && cv.OptionsBehavior.AllowDeleteRows != DefaultBoolean.False && cv.OptionsBehavior.Editable && !cv.OptionsBehavior.ReadOnly)
             { cv.DeleteRow(cv.FocusedRowHandle); e.Handled = true; }
             else if (e.KeyCode == Keys.F2 && grid.CurrentCell != null)
                 e.Handled = ShowInplaceEditor(grid.CurrentCell.RowIndex, ColumnAt(grid.CurrentCell.ColumnIndex), null);

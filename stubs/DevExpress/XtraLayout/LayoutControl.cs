@@ -150,7 +150,7 @@ namespace DevExpress.XtraLayout
         public BaseItemCollection Items { get; }
         public LayoutMode LayoutMode { get; set; }
         public bool GroupBordersVisible { get; set; } = true;
-        public bool EnableIndentsWithoutBorders { get; set; }
+        public DevExpress.Utils.DefaultBoolean EnableIndentsWithoutBorders { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public bool ExpandButtonVisible { get; set; }
         public bool Expanded { get; set; } = true;
         public FlowDirection FlowDirection { get; set; }

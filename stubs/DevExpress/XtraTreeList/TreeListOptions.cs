@@ -60,7 +60,7 @@ namespace DevExpress.XtraTreeList
         public bool ShowFindButton { get; set; } = true;
         public bool ShowClearButton { get; set; } = true;
         public bool ShowCloseButton { get; set; } = true;
-        public bool ExpandNodesOnSearch { get; set; } = true;
+        public DevExpress.Utils.DefaultBoolean ExpandNodesOnSearch { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public string FindNullPrompt { get; set; } = "";
         public string FindFilterColumns { get; set; } = "*";
         public FindMode FindMode { get; set; }
@@ -84,7 +84,7 @@ namespace DevExpress.XtraTreeList
 
     public class TreeListOptionsFilter
     {
-        public bool AllowAutoFilterConditionChange { get; set; } = true;
+        public DevExpress.Utils.DefaultBoolean AllowAutoFilterConditionChange { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public bool ExpandNodesOnFiltering { get; set; }
         public FilterMode FilterMode { get; set; }
     }

@@ -51,13 +51,19 @@ namespace DevExpress.XtraGrid.Columns
         {
             get
             {
-                if (UnboundType != DevExpress.Data.UnboundColumnType.Bound) return DevExpress.Data.UnboundTypes.ToType(UnboundType);
+                if (UnboundType != DevExpress.Data.UnboundColumnType.Bound) return unboundDataType ?? DevExpress.Data.UnboundTypes.ToType(UnboundType);
                 return view?.GetFieldType(FieldName) ?? typeof(object);
             }
         }
 
         public DevExpress.Data.UnboundColumnType UnboundType { get; set; }
-        public DevExpress.Data.UnboundColumnType UnboundDataType { get => UnboundType; set => UnboundType = value; }
+        /// <summary>The unbound column's value type; setting it makes the column unbound.</summary>
+        public Type UnboundDataType
+        {
+            get => UnboundType == DevExpress.Data.UnboundColumnType.Bound ? typeof(void) : unboundDataType ?? DevExpress.Data.UnboundTypes.ToType(UnboundType);
+            set { unboundDataType = value == typeof(void) ? null : value; UnboundType = unboundDataType == null ? DevExpress.Data.UnboundColumnType.Bound : DevExpress.Data.UnboundTypes.FromType(unboundDataType); }
+        }
+        Type unboundDataType;
         public string UnboundExpression { get; set; } = "";
 
         public DevExpress.Data.ColumnSortOrder SortOrder { get => sortOrder; set { sortOrder = value; if (value != DevExpress.Data.ColumnSortOrder.None && sortIndex < 0) sortIndex = 0; if (value == DevExpress.Data.ColumnSortOrder.None) sortIndex = -1; view?.OnDataChanged(); } }
@@ -126,18 +132,18 @@ namespace DevExpress.XtraGrid.Columns
         public bool ReadOnly { get; set; }
         public bool AllowFocus { get; set; } = true;
         public bool AllowShowHide { get; set; } = true;
-        public bool AllowGroup { get; set; } = true;
+        public DevExpress.Utils.DefaultBoolean AllowGroup { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public bool AllowMove { get; set; } = true;
-        public bool AllowSort { get; set; } = true;
+        public DevExpress.Utils.DefaultBoolean AllowSort { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public bool AllowSize { get; set; } = true;
-        public bool AllowMerge { get; set; } = true;
+        public DevExpress.Utils.DefaultBoolean AllowMerge { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public bool AllowIncrementalSearch { get; set; } = true;
         public bool FixedWidth { get; set; }
         public bool ShowCaption { get; set; } = true;
         public bool ShowInCustomizationForm { get; set; } = true;
         public bool ShowInExpressionEditor { get; set; } = true;
         public bool TabStop { get; set; } = true;
-        public bool Printable { get; set; } = true;
+        public DevExpress.Utils.DefaultBoolean Printable { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
     }
 
     public class OptionsColumnFilter

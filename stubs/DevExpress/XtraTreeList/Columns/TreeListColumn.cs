@@ -62,7 +62,7 @@ namespace DevExpress.XtraTreeList.Columns
         public bool AllowSize { get; set; } = true;
         public bool ShowInCustomizationForm { get; set; } = true;
         public bool FixedWidth { get; set; }
-        public bool Printable { get; set; } = true;
+        public DevExpress.Utils.DefaultBoolean Printable { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public bool AllowIncrementalSearch { get; set; } = true;
         public bool AllowMoveToCustomizationForm { get; set; } = true;
         public bool ShowInExpressionEditor { get; set; } = true;

@@ -279,10 +279,10 @@ namespace DevExpress.XtraGrid.Views.Grid
         public bool ShowFooter { get; set; }
         public bool EnableAppearanceEvenRow { get; set; }
         public bool EnableAppearanceOddRow { get; set; }
-        public bool ColumnHeaderAutoHeight { get; set; }
+        public DevExpress.Utils.DefaultBoolean ColumnHeaderAutoHeight { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public bool ShowColumnHeaders { get; set; } = true;
-        public bool ShowVerticalLines { get; set; } = true;
-        public bool ShowHorizontalLines { get; set; } = true;
+        public DevExpress.Utils.DefaultBoolean ShowVerticalLines { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
+        public DevExpress.Utils.DefaultBoolean ShowHorizontalLines { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public bool ShowDetailButtons { get; set; } = true;
         public int BestFitMaxRowCount { get; set; } = -1;
         public NewItemRowPosition NewItemRowPosition { get; set; }
@@ -327,7 +327,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         public bool EnableFooterMenu { get; set; } = true;
         public bool EnableGroupPanelMenu { get; set; } = true;
         public bool EnableGroupRowMenu { get; set; }
-        public bool ShowAddNewSummaryItem { get; set; }
+        public DevExpress.Utils.DefaultBoolean ShowAddNewSummaryItem { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public bool ShowAutoFilterRowItem { get; set; } = true;
         public bool ShowConditionalFormattingItem { get; set; }
         public bool ShowDateTimeGroupIntervalItems { get; set; } = true;
