@@ -7,7 +7,7 @@ using DevExpress.XtraEditors.Repository;
 
 namespace DevExpress.XtraEditors.Container
 {
-    public class EditorContainer : Control, ISupportInitialize
+    public class EditorContainer : UserControl, ISupportInitialize
     {
         public RepositoryItemCollection RepositoryItems { get; } = new RepositoryItemCollection();
         public virtual void BeginInit() { }

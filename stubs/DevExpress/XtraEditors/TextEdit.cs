@@ -173,7 +173,7 @@ namespace DevExpress.XtraEditors
         {
             if (buttonsPanel == null) return;
             buttonsPanel.Controls.Clear();
-            foreach (var b in Properties.Buttons)
+            foreach (EditorButton b in Properties.Buttons)
             {
                 if (!b.Visible) continue;
                 var btn = new Button { Text = Glyph(b), Enabled = b.Enabled, Width = b.Width > 0 ? b.Width : 20, Height = 20, Margin = Padding.Empty, FlatStyle = FlatStyle.Flat, TabStop = false, Tag = b };

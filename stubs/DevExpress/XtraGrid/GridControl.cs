@@ -15,7 +15,7 @@ using DevExpress.XtraGrid.Views.Grid.ViewInfo;
 
 namespace DevExpress.XtraGrid
 {
-    public class GridControl : UserControl, ISupportInitialize
+    public class GridControl : DevExpress.XtraEditors.Container.EditorContainer
     {
         public const int InvalidRowHandle = int.MinValue;
         public const int NewItemRowHandle = int.MinValue + 1;
@@ -73,7 +73,6 @@ namespace DevExpress.XtraGrid
         public ViewRepositoryCollection ViewCollection { get; }
         public GridLevelTree LevelTree { get; }
         public ControlNavigator EmbeddedNavigator { get; } = new ControlNavigator();
-        public DevExpress.XtraEditors.Repository.RepositoryItemCollection RepositoryItems { get; } = new DevExpress.XtraEditors.Repository.RepositoryItemCollection();
         public DevExpress.Utils.ToolTipController ToolTipController { get; set; }
         public DevExpress.LookAndFeel.UserLookAndFeel LookAndFeel { get; } = new DevExpress.LookAndFeel.UserLookAndFeel();
         public bool IsPrinting => false;
@@ -92,8 +91,8 @@ namespace DevExpress.XtraGrid
         public string DataMember { get => dataMember; set { dataMember = value ?? ""; if (dataSource != null) (mainView as ColumnView)?.SetDataSource(dataSource); } }
         public event EventHandler DataSourceChanged;
 
-        public void BeginInit() { updateLock++; }
-        public void EndInit() { if (updateLock > 0) updateLock--; SyncView(); }
+        public override void BeginInit() { updateLock++; }
+        public override void EndInit() { if (updateLock > 0) updateLock--; SyncView(); }
         public void BeginUpdate() { updateLock++; }
         public void EndUpdate() { if (updateLock > 0) updateLock--; SyncView(); }
         public void ForceInitialize() => SyncView();
@@ -744,11 +743,8 @@ namespace DevExpress.XtraGrid
         public void AddRange(GridLevelNode[] nodes) { foreach (var n in nodes) Add(n); }
     }
 
-    /// <summary>The grid's record navigator: kept settings only.</summary>
-    public class ControlNavigator
+    /// <summary>The grid's record navigator: a style control whose settings are kept (it is not placed on the grid).</summary>
+    public class ControlNavigator : DevExpress.XtraEditors.BaseStyleControl
     {
-        public AppearanceObject Appearance { get; } = new AppearanceObject();
-        public Padding Margin { get; set; }
-        public bool Visible { get; set; } = true;
     }
 }

@@ -1,5 +1,7 @@
 // Stands in for DevExpress.XtraEditors.Controls.EditorButton: a button of a button edit, with its collection.
 using System;
+using System.Collections;
+using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Drawing;
 using DevExpress.Utils;
@@ -52,18 +54,26 @@ namespace DevExpress.XtraEditors.Controls
         public ImageLocation Location { get; set; }
     }
 
-    public class EditorButtonCollection : Collection<EditorButton>
+    public class EditorButtonCollection : CollectionBase, IEnumerable<EditorButton>
     {
         public event EventHandler CollectionChanged;
+        public EditorButton this[int index] { get => (EditorButton)List[index]; set => List[index] = value; }
+        public EditorButton this[string caption] { get { foreach (EditorButton b in List) if (b.Caption == caption) return b; return null; } }
+        public void Add(EditorButton button) => List.Add(button);
         public void AddRange(EditorButton[] buttons) { foreach (var b in buttons) Add(b); }
-        public EditorButton this[string caption] { get { foreach (var b in this) if (b.Caption == caption) return b; return null; } }
-        public int VisibleCount { get { int n = 0; foreach (var b in this) if (b.Visible) n++; return n; } }
-        public void Assign(EditorButtonCollection other) { Clear(); foreach (var b in other) Add(b); }
-        protected override void InsertItem(int index, EditorButton item) { base.InsertItem(index, item); item.Collection = this; Changed(); }
-        protected override void RemoveItem(int index) { base.RemoveItem(index); Changed(); }
-        protected override void ClearItems() { base.ClearItems(); Changed(); }
-        protected override void SetItem(int index, EditorButton item) { base.SetItem(index, item); item.Collection = this; Changed(); }
+        public void Insert(int index, EditorButton button) => List.Insert(index, button);
+        public void Remove(EditorButton button) => List.Remove(button);
+        public bool Contains(EditorButton button) => List.Contains(button);
+        public int IndexOf(EditorButton button) => List.IndexOf(button);
+        public int VisibleCount { get { int n = 0; foreach (EditorButton b in List) if (b.Visible) n++; return n; } }
+        public void Assign(EditorButtonCollection other) { Clear(); foreach (EditorButton b in other) Add(b); }
+        protected override void OnInsertComplete(int index, object value) { ((EditorButton)value).Collection = this; Changed(); }
+        protected override void OnSetComplete(int index, object oldValue, object newValue) { ((EditorButton)newValue).Collection = this; Changed(); }
+        protected override void OnRemoveComplete(int index, object value) => Changed();
+        protected override void OnClearComplete() => Changed();
         internal void NotifyChanged() => Changed();
         private void Changed() => CollectionChanged?.Invoke(this, EventArgs.Empty);
+        public new IEnumerator<EditorButton> GetEnumerator() { foreach (EditorButton b in List) yield return b; }
+        IEnumerator<EditorButton> IEnumerable<EditorButton>.GetEnumerator() => GetEnumerator();
     }
 }

@@ -31,7 +31,18 @@ namespace DevExpress.XtraTreeList.Columns
         public TreeListOptionsColumn OptionsColumn { get; } = new TreeListOptionsColumn();
         public TreeListOptionsColumnFilter OptionsFilter { get; } = new TreeListOptionsColumnFilter();
         public DevExpress.XtraTreeList.Data.UnboundColumnType UnboundType { get; set; }
-        public DevExpress.XtraTreeList.Data.UnboundColumnType UnboundDataType { get => UnboundType; set => UnboundType = value; }
+        /// <summary>The unbound column's value type; setting it makes the column unbound.</summary>
+        public Type UnboundDataType
+        {
+            get => unboundDataType ?? (UnboundType == DevExpress.XtraTreeList.Data.UnboundColumnType.Bound ? typeof(void) : DevExpress.Data.UnboundTypes.ToType((DevExpress.Data.UnboundColumnType)Enum.Parse(typeof(DevExpress.Data.UnboundColumnType), UnboundType.ToString())));
+            set
+            {
+                unboundDataType = value == typeof(void) ? null : value;
+                UnboundType = unboundDataType == null ? DevExpress.XtraTreeList.Data.UnboundColumnType.Bound
+                    : (DevExpress.XtraTreeList.Data.UnboundColumnType)Enum.Parse(typeof(DevExpress.XtraTreeList.Data.UnboundColumnType), DevExpress.Data.UnboundTypes.FromType(unboundDataType).ToString());
+            }
+        }
+        Type unboundDataType;
         public string UnboundExpression { get; set; } = "";
         public DevExpress.XtraGrid.Columns.ColumnFilterMode FilterMode { get; set; }
         public DevExpress.Data.ColumnSortOrder SortOrder { get; set; }
