@@ -25,6 +25,12 @@ namespace DevExpress.LookAndFeel
         string ISkinProvider.SkinName => ActiveSkinName;
     }
 
+    public static class LookAndFeelHelper
+    {
+        /// <summary>The colour the look-and-feel paints a system colour with: its current value (there are no skins here).</summary>
+        public static Color GetSystemColor(UserLookAndFeel lookAndFeel, Color color) => color.IsSystemColor ? Color.FromArgb(color.ToArgb()) : color;
+    }
+
     /// <summary>Named colours of the active skin; here the matching system colours.</summary>
     public static class DXSkinColors
     {

@@ -27,6 +27,12 @@ namespace DevExpress.Utils.Drawing
         public void DrawEllipse(Pen pen, Rectangle r) => Graphics.DrawEllipse(pen, r);
         public void DrawImage(Image image, Rectangle r) => Graphics.DrawImage(image, r);
         public void DrawImage(Image image, Point p) => Graphics.DrawImage(image, p);
+        /// <summary>Draws the SVG image rendered at the rectangle's size.</summary>
+        public void DrawSvgImage(Svg.SvgImage image, Rectangle r, object palette)
+        {
+            if (image == null || r.Width <= 0 || r.Height <= 0) return;
+            using (var bmp = Svg.SvgBitmap.Create(image).Render(r.Size, palette)) Graphics.DrawImage(bmp, r);
+        }
         public void DrawString(string text, Font font, Brush brush, Rectangle r) => Graphics.DrawString(text, font, brush, r);
         public void DrawString(string text, Font font, Brush brush, Rectangle r, StringFormat format) => Graphics.DrawString(text, font, brush, r, format);
         public void DrawString(string text, Font font, Color color, Rectangle r) => Graphics.DrawString(text, font, GetSolidBrush(color), r);
