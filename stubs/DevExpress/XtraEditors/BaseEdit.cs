@@ -122,6 +122,8 @@ namespace DevExpress.XtraEditors
             if (FormatEditValue == null) return value;
             var e = new ConvertEditValueEventArgs(value); FormatEditValue(this, e); return e.Value;
         }
+        /// <summary>The editor's laid-out parts.</summary>
+        public virtual ViewInfo.BaseEditViewInfo GetViewInfo() => new ViewInfo.BaseEditViewInfo(this);
         protected object ParseValue(object value)
         {
             if (ParseEditValue != null) { var e = new ConvertEditValueEventArgs(value); ParseEditValue(this, e); value = e.Value; }

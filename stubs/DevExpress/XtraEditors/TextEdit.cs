@@ -169,6 +169,19 @@ namespace DevExpress.XtraEditors
 
         protected override void ApplyProperties() { base.ApplyProperties(); RebuildButtons(); }
 
+        /// <summary>The shown buttons with their bounds in this editor.</summary>
+        public override ViewInfo.BaseEditViewInfo GetViewInfo()
+        {
+            var info = new ViewInfo.ButtonEditViewInfo(this);
+            foreach (Control c in buttonsPanel.Controls)
+            {
+                if (!(c.Tag is EditorButton b)) continue;
+                var args = new Drawing.EditorButtonObjectInfoArgs(b, new Rectangle(buttonsPanel.Left + c.Left, buttonsPanel.Top + c.Top, c.Width, c.Height));
+                (b.IsLeft ? info.LeftButtons : info.RightButtons).Add(args);
+            }
+            return info;
+        }
+
         private void RebuildButtons()
         {
             if (buttonsPanel == null) return;

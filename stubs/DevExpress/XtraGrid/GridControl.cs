@@ -23,7 +23,7 @@ namespace DevExpress.XtraGrid
 
         readonly DataGridView grid;
         readonly Label footer;
-        readonly TextBox findBox;
+        readonly DevExpress.XtraGrid.Controls.FindControl findBox;
         readonly Panel filterRow = new Panel { Dock = DockStyle.Top, Height = 22, Visible = false };
         BaseView mainView;
         object dataSource;
@@ -41,7 +41,7 @@ namespace DevExpress.XtraGrid
                 EditMode = DataGridViewEditMode.EditProgrammatically, ReadOnly = true,
             };
             footer = new Label { Dock = DockStyle.Bottom, Height = 22, Visible = false, TextAlign = ContentAlignment.MiddleLeft };
-            findBox = new TextBox { Dock = DockStyle.Top, Visible = false };
+            findBox = new DevExpress.XtraGrid.Controls.FindControl { Dock = DockStyle.Top, Visible = false };
             Controls.Add(grid);
             Controls.Add(footer);
             Controls.Add(filterRow);
@@ -49,7 +49,7 @@ namespace DevExpress.XtraGrid
             ViewCollection = new ViewRepositoryCollection(this);
             LevelTree = new GridLevelTree(this);
             HookGrid();
-            findBox.TextChanged += (s, e) => (mainView as ColumnView)?.ApplyFindFilter(findBox.Text);
+            findBox.FindEdit.MaskBox.TextChanged += (s, e) => (mainView as ColumnView)?.ApplyFindFilter(findBox.FindEdit.Text);
             MainView = defaultView = new GridView();
         }
         BaseView defaultView;
@@ -746,5 +746,15 @@ namespace DevExpress.XtraGrid
     /// <summary>The grid's record navigator: a style control whose settings are kept (it is not placed on the grid).</summary>
     public class ControlNavigator : DevExpress.XtraEditors.BaseStyleControl
     {
+    }
+}
+
+namespace DevExpress.XtraGrid.Controls
+{
+    /// <summary>The grid's find panel: the box whose text filters the rows.</summary>
+    public class FindControl : Panel
+    {
+        public FindControl() { Height = 24; Controls.Add(FindEdit); }
+        public DevExpress.XtraEditors.TextEdit FindEdit { get; } = new DevExpress.XtraEditors.TextEdit { Dock = DockStyle.Fill };
     }
 }
