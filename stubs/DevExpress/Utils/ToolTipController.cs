@@ -43,6 +43,17 @@ namespace DevExpress.Utils
             BeforeShow?.Invoke(this, be);
             ShowHint(args?.ToolTip ?? args?.SuperTip?.ToString());
         }
+        /// <summary>Shows the hint at a screen point; with AutoHide off it stays until HideHint.</summary>
+        public void ShowHint(ToolTipControllerShowEventArgs args, Point location)
+        {
+            var be = new ToolTipControllerShowEventArgs { ToolTip = args?.ToolTip, Title = args?.Title, SuperTip = args?.SuperTip, AutoHide = args?.AutoHide ?? true };
+            BeforeShow?.Invoke(this, be);
+            var text = args?.ToolTip ?? args?.SuperTip?.ToString();
+            var control = Form.ActiveForm;
+            if (control == null || string.IsNullOrEmpty(text)) return;
+            if (be.AutoHide) tip.Show(text, control, control.PointToClient(location), AutoPopDelay > 0 ? AutoPopDelay : 5000);
+            else tip.Show(text, control, control.PointToClient(location));
+        }
         public void ShowHint(ToolTipControlInfo info) => ShowHint(info?.Text);
         private void ShowHint(string text, Control control, Point location)
         {
@@ -97,6 +108,7 @@ namespace DevExpress.Utils
         public bool Rounded { get; set; }
         public object SelectedObject { get; set; }
         public Control SelectedControl { get; set; }
+        public bool AutoHide { get; set; } = true;
     }
 
     public class SuperToolTip

@@ -290,6 +290,8 @@ namespace DevExpress.XtraGrid
         /// <summary>The column header band across the grid, and the width its shown columns take.</summary>
         internal Rectangle GetColumnPanel() { var r = grid.DisplayRectangle; return new Rectangle(r.Left, r.Top, r.Width, ColumnHeaderHeight); }
         internal int ColumnPanelWidth => grid.Columns.Cast<DataGridViewColumn>().Where(c => c.Visible).Sum(c => c.Width);
+        internal int ContentHeight => ColumnHeaderHeight + grid.RowCount * grid.RowTemplate.Height + (footer.Visible ? footer.Height : 0)
+            + (findBox.Visible ? findBox.Height : 0) + (filterRow.Visible ? filterRow.Height : 0);
         internal Rectangle GetRowsArea()
         {
             var r = grid.DisplayRectangle;

@@ -23,7 +23,7 @@ namespace DevExpress.XtraReports.UI
     public enum XRColumnSortOrder { None, Ascending, Descending }
     public enum ReportUnit { HundredthsOfAnInch, TenthsOfAMillimeter, Pixels }
     public enum SummaryRunning { None, Group, Page, Report }
-    public enum SummaryFunc { Sum, Avg, Count, Min, Max, RecordNumber }
+    public enum SummaryFunc { Sum, Avg, Count, Min, Max, RecordNumber, Median }
     public enum BandKind { TopMargin, BottomMargin, ReportHeader, ReportFooter, PageHeader, PageFooter, GroupHeader, GroupFooter, Detail, DetailReport, SubBand }
 
     public class StylePriority

@@ -40,8 +40,10 @@ namespace DevExpress.XtraGrid.Views.WinExplorer
         internal override void OnRowShown(int rowHandle) => CustomDrawItem?.Invoke(this, new WinExplorerViewCustomDrawItemEventArgs(rowHandle));
         internal override void OnRowClicked(int rowHandle, MouseEventArgs e, bool doubleClick)
         {
-            if (doubleClick) ItemDoubleClick?.Invoke(this, new WinExplorerViewItemDoubleClickEventArgs(rowHandle, e));
-            else ItemClick?.Invoke(this, new WinExplorerViewItemClickEventArgs(rowHandle, e));
+            var bounds = GridControl?.GetRowsInfo().FirstOrDefault(r => r.RowHandle == rowHandle)?.Bounds ?? System.Drawing.Rectangle.Empty;
+            var info = new WinExplorerItemViewInfo(rowHandle, bounds);
+            if (doubleClick) ItemDoubleClick?.Invoke(this, new WinExplorerViewItemDoubleClickEventArgs(rowHandle, e) { ItemInfo = info });
+            else ItemClick?.Invoke(this, new WinExplorerViewItemClickEventArgs(rowHandle, e) { ItemInfo = info });
         }
     }
 
@@ -102,6 +104,16 @@ namespace DevExpress.XtraGrid.Views.WinExplorer
         public WinExplorerViewItemClickEventArgs(int rowHandle, MouseEventArgs mouse) { RowHandle = rowHandle; MouseInfo = mouse; }
         public int RowHandle { get; }
         public MouseEventArgs MouseInfo { get; }
+        public WinExplorerItemViewInfo ItemInfo { get; internal set; }
+    }
+
+    /// <summary>Where a clicked item lies; items show as plain rows, so they have no check box of their own (empty bounds).</summary>
+    public class WinExplorerItemViewInfo
+    {
+        internal WinExplorerItemViewInfo(int rowHandle, System.Drawing.Rectangle bounds) { RowHandle = rowHandle; Bounds = bounds; }
+        public int RowHandle { get; }
+        public System.Drawing.Rectangle Bounds { get; }
+        public System.Drawing.Rectangle CheckBoxBounds => System.Drawing.Rectangle.Empty;
     }
     public delegate void WinExplorerViewItemClickEventHandler(object sender, WinExplorerViewItemClickEventArgs e);
 

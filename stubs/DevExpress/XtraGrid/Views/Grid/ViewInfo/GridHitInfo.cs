@@ -1,4 +1,5 @@
 // Stands in for DevExpress DevExpress.XtraGrid.Views.Grid.ViewInfo: what lies under a point of the grid, and the view's layout info.
+using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Linq;
@@ -46,6 +47,8 @@ namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
         public GridViewRects ViewRects => new GridViewRects(view.GridControl?.GetRowsArea() ?? Rectangle.Empty, Bounds)
         { ColumnPanel = view.GridControl?.GetColumnPanel() ?? Rectangle.Empty, ColumnPanelWidth = view.GridControl?.ColumnPanelWidth ?? 0 };
         public int ColumnRowHeight => view.GridControl?.ColumnHeaderHeight ?? 0;
+        /// <summary>The height the view needs to show all its rows (header, rows, footer), at most the given bounds' height.</summary>
+        public int CalcRealViewHeight(Rectangle bounds, bool fullHeight) => Math.Min(bounds.Height, view.GridControl?.ContentHeight ?? 0);
     }
 
     public class GridRowInfo
