@@ -45,6 +45,15 @@ namespace DevExpress.XtraPrinting
     }
     /// <summary>The document information written into the PDF's Info entry.</summary>
     public class PdfExportOptions : ExportOptionsBase { public PdfDocumentOptions DocumentOptions { get; } = new PdfDocumentOptions(); }
+    public class TextExportOptions : ExportOptionsBase
+    {
+        public System.Text.Encoding Encoding { get; set; } = System.Text.Encoding.UTF8;
+    }
+    /// <summary>XLSX export options with the export type (the stand-in writes the same sheet for either type).</summary>
+    public class XlsxExportOptionsEx : XlsxExportOptions
+    {
+        public DevExpress.Export.ExportType ExportType { get; set; }
+    }
     public class XlsxExportOptions : ExportOptionsBase
     {
         public TextExportMode TextExportMode { get; set; }
@@ -112,6 +121,13 @@ namespace DevExpress.XtraPrinting
         public void ExportToXlsx(Stream stream) => ExportToXlsx(stream, null);
         public void ExportToXlsx(Stream stream, XlsxExportOptions options) => PlainExport.WriteXlsx(AllLines(), stream, options?.SheetName);
         public void ExportToText(string path) => File.WriteAllLines(path, AllLines());
+        /// <summary>The document's lines, in the options' encoding.</summary>
+        public void ExportToText(Stream stream, TextExportOptions options)
+        {
+            var writer = new StreamWriter(stream, options?.Encoding ?? System.Text.Encoding.UTF8);
+            foreach (var line in AllLines()) writer.WriteLine(line);
+            writer.Flush();
+        }
 
         public void Print() => Print(PageSettings.PrinterName);
         public void Print(string printerName) => PlainExport.Print(this, printerName, false);

@@ -15,6 +15,7 @@ namespace DevExpress.XtraTreeList
     public enum FindMode { Default, Always, FindClick }
     public enum FilterMode { Default, Standard, Smart, Extended, ParentBranch, EntireBranch, Matches }
     public enum AutoFilterCondition { Default, Like, Equals, Contains, BeginsWith, EndsWith }
+    public enum DefaultNodeCheckBoxStyle { Default, Check, Radio }
     public enum HitInfoType { None, Cell, Row, Column, ColumnEdge, Button, StateImage, SelectImage, NodeCheckBox, RowIndicator, Empty, VScrollBar, HScrollBar, FilterPanel, AutoFilterRow }
 
     public class TreeListOptionsView
@@ -31,7 +32,7 @@ namespace DevExpress.XtraTreeList
         public bool EnableAppearanceOddRow { get; set; }
         public DrawFocusRectStyle FocusRectStyle { get; set; }
         public DevExpress.XtraGrid.Views.Base.ShowFilterPanelMode ShowFilterPanelMode { get; set; }
-        public DevExpress.XtraEditors.Controls.CheckBoxStyle CheckBoxStyle { get; set; }
+        public DefaultNodeCheckBoxStyle CheckBoxStyle { get; set; }
     }
 
     public class TreeListOptionsBehavior

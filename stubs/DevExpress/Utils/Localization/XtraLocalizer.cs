@@ -30,10 +30,16 @@ namespace DevExpress.XtraEditors.Controls
 
 namespace DevExpress.Utils
 {
-    public class LayoutAllowEventArgs : EventArgs
+    /// <summary>A saved layout being loaded: the version it was saved with.</summary>
+    public class LayoutUpgradeEventArgs : EventArgs
     {
-        public LayoutAllowEventArgs(string previousVersion) { PreviousVersion = previousVersion; }
+        public LayoutUpgradeEventArgs(string previousVersion) { PreviousVersion = previousVersion; }
         public string PreviousVersion { get; }
+    }
+
+    public class LayoutAllowEventArgs : LayoutUpgradeEventArgs
+    {
+        public LayoutAllowEventArgs(string previousVersion) : base(previousVersion) { }
         public bool Allow { get; set; } = true;
     }
     public delegate void LayoutAllowEventHandler(object sender, LayoutAllowEventArgs e);

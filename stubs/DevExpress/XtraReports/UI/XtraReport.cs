@@ -90,6 +90,7 @@ namespace DevExpress.XtraReports.UI
         public void ExportToPdf(string path, PdfExportOptions options) { EnsureDocument(); PrintingSystem.ExportToPdf(path, options); }
         public void ExportToPdf(Stream stream) => ExportToPdf(stream, null);
         public void ExportToPdf(Stream stream, PdfExportOptions options) { EnsureDocument(); PrintingSystem.ExportToPdf(stream, options); }
+        public void ExportToText(Stream stream, TextExportOptions options) { EnsureDocument(); PrintingSystem.ExportToText(stream, options); }
         public void ExportToXlsx(string path) => ExportToXlsx(path, null);
         public void ExportToXlsx(string path, XlsxExportOptions options) { EnsureDocument(); PrintingSystem.ExportToXlsx(path, options); }
         public void ExportToXlsx(Stream stream, XlsxExportOptions options = null) { EnsureDocument(); PrintingSystem.ExportToXlsx(stream, options); }
