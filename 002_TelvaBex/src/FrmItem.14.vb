@@ -1,3 +1,4 @@
+Imports DevExpress.XtraEditors
 Imports System.Data.SqlClient
 Partial Public Class FrmItem
     Inherits DevExpress.XtraEditors.XtraForm

@@ -1,3 +1,4 @@
+Imports DevExpress.XtraEditors
 Partial Public Class FrmSheet
     Inherits DevExpress.XtraEditors.XtraForm
 

@@ -1,3 +1,4 @@
+Imports DevExpress.XtraEditors
 Imports DevExpress.Skins
 Imports Newtonsoft.Json
 

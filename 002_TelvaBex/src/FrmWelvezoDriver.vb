@@ -1,3 +1,4 @@
+Imports DevExpress.XtraEditors
 Imports System.Drawing.Printing
 Imports DevExpress.XtraEditors.Controls
 Imports DevExpress.XtraGrid

@@ -36,7 +36,8 @@ namespace DevExpress.Drawing
         public override string ToString() => $"{Name}, {Size}pt, {Style}";
     }
 
-    public struct DXMargins
+    /// <summary>Page margins: a class, so a report's margins can be changed one side at a time.</summary>
+    public class DXMargins
     {
         public DXMargins(float left, float right, float top, float bottom) { Left = left; Right = right; Top = top; Bottom = bottom; }
         public float Left { get; set; }
@@ -44,7 +45,7 @@ namespace DevExpress.Drawing
         public float Top { get; set; }
         public float Bottom { get; set; }
         public static DXMargins Empty => new DXMargins(0, 0, 0, 0);
-        public static implicit operator System.Drawing.Printing.Margins(DXMargins m) => new System.Drawing.Printing.Margins((int)m.Left, (int)m.Right, (int)m.Top, (int)m.Bottom);
+        public static implicit operator System.Drawing.Printing.Margins(DXMargins m) => m == null ? null : new System.Drawing.Printing.Margins((int)m.Left, (int)m.Right, (int)m.Top, (int)m.Bottom);
         public static implicit operator DXMargins(System.Drawing.Printing.Margins m) => m == null ? Empty : new DXMargins(m.Left, m.Right, m.Top, m.Bottom);
     }
 }

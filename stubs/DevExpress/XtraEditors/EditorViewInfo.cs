@@ -1,5 +1,6 @@
-// Stands in for DevExpress.XtraEditors.ViewInfo (an editor's laid-out parts) and DevExpress.XtraEditors.Drawing
-// EditorButtonObjectInfoArgs (one editor button and where it lies in the editor).
+// Stands in for DevExpress.XtraEditors.ViewInfo (an editor's laid-out parts) and EditorButtonObjectInfoArgs (one editor
+// button and where it lies in the editor). The latter is kept here: a DevExpress.XtraEditors.Drawing namespace would hide
+// System.Drawing from files that write Drawing.X and import DevExpress.XtraEditors.
 using System.Collections.Generic;
 using System.Drawing;
 using DevExpress.XtraEditors.Controls;
@@ -17,13 +18,10 @@ namespace DevExpress.XtraEditors.ViewInfo
     public class ButtonEditViewInfo : BaseEditViewInfo
     {
         internal ButtonEditViewInfo(BaseEdit owner) : base(owner) { }
-        public List<Drawing.EditorButtonObjectInfoArgs> LeftButtons { get; } = new List<Drawing.EditorButtonObjectInfoArgs>();
-        public List<Drawing.EditorButtonObjectInfoArgs> RightButtons { get; } = new List<Drawing.EditorButtonObjectInfoArgs>();
+        public List<EditorButtonObjectInfoArgs> LeftButtons { get; } = new List<EditorButtonObjectInfoArgs>();
+        public List<EditorButtonObjectInfoArgs> RightButtons { get; } = new List<EditorButtonObjectInfoArgs>();
     }
-}
 
-namespace DevExpress.XtraEditors.Drawing
-{
     public class EditorButtonObjectInfoArgs : Utils.Drawing.ObjectInfoArgs
     {
         public EditorButtonObjectInfoArgs(EditorButton button, Rectangle bounds) { Button = button; Bounds = bounds; }

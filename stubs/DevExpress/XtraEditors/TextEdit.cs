@@ -176,7 +176,7 @@ namespace DevExpress.XtraEditors
             foreach (Control c in buttonsPanel.Controls)
             {
                 if (!(c.Tag is EditorButton b)) continue;
-                var args = new Drawing.EditorButtonObjectInfoArgs(b, new Rectangle(buttonsPanel.Left + c.Left, buttonsPanel.Top + c.Top, c.Width, c.Height));
+                var args = new ViewInfo.EditorButtonObjectInfoArgs(b, new Rectangle(buttonsPanel.Left + c.Left, buttonsPanel.Top + c.Top, c.Width, c.Height));
                 (b.IsLeft ? info.LeftButtons : info.RightButtons).Add(args);
             }
             return info;

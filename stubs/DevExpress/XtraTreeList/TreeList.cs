@@ -187,7 +187,6 @@ namespace DevExpress.XtraTreeList
             }
             return n;
         }
-        public TreeListNode AppendNode(object nodeData, int parentNodeId) => AppendNode(nodeData, FindNodeByID(parentNodeId));
         public TreeListNode AppendNode(object nodeData, TreeListNode parentNode, object tag) { var n = AppendNode(nodeData, parentNode); n.Tag = tag; return n; }
 
         public void DeleteNode(TreeListNode node)

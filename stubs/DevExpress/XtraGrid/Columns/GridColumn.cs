@@ -108,8 +108,15 @@ namespace DevExpress.XtraGrid.Columns
         /// <summary>The column's first total summary (made on first use).</summary>
         public GridColumnSummaryItem SummaryItem { get { if (Summary.Count == 0) Summary.Add(new GridColumnSummaryItem()); return Summary[0]; } }
 
-        public DevExpress.XtraEditors.Repository.RepositoryItem ColumnEdit { get; set; }
-        public string ColumnEditName => ColumnEdit?.Name ?? "";
+        DevExpress.XtraEditors.Repository.RepositoryItem columnEdit;
+        string columnEditName = "";
+        /// <summary>The column's editor; when only its name was given, the grid's repository item of that name.</summary>
+        public DevExpress.XtraEditors.Repository.RepositoryItem ColumnEdit
+        {
+            get => columnEdit ?? (columnEditName.Length == 0 ? null : view?.GridControl?.RepositoryItems.FirstOrDefault(r => r.Name == columnEditName));
+            set { columnEdit = value; columnEditName = value?.Name ?? ""; }
+        }
+        public string ColumnEditName { get => columnEdit?.Name ?? columnEditName; set { columnEditName = value ?? ""; if (columnEdit != null && columnEdit.Name != columnEditName) columnEdit = null; } }
 
         /// <summary>The value's text: through the column's editor when it has one (the column's format, when set, first).</summary>
         internal string FormatDisplayText(object value) =>

@@ -620,7 +620,7 @@ namespace DevExpress.XtraGrid.Views.Base
             set => ActiveFilterCriteria = CriteriaOperator.Parse(value);
         }
         public ViewFilter ActiveFilter => new ViewFilter(this);
-        public string FindFilterText => findFilterText;
+        public string FindFilterText { get => findFilterText; set => ApplyFindFilter(value); }
         public void ApplyFindFilter(string text) { findFilterText = text ?? ""; OnDataChanged(); }
         public void ClearFindFilter() => ApplyFindFilter("");
         public void ClearColumnsFilter()
