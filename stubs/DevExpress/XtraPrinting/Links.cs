@@ -249,6 +249,8 @@ namespace DevExpress.XtraPrinting
         }
 
         public void ShowPreview() { EnsureDocument(); PrintingSystemBase.ShowPreview(); }
+        /// <summary>Shows the preview; the look-and-feel is kept for nothing here (the preview is a plain window).</summary>
+        public void ShowPreview(DevExpress.LookAndFeel.UserLookAndFeel lookAndFeel) => ShowPreview();
         public void ShowPreviewDialog() { EnsureDocument(); PrintingSystemBase.ShowPreviewDialog(); }
         public void ShowRibbonPreview(object lookAndFeel = null) => ShowPreview();
         public void ShowRibbonPreviewDialog(object lookAndFeel = null) => ShowPreviewDialog();
