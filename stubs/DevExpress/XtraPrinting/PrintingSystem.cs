@@ -23,6 +23,17 @@ namespace DevExpress.XtraPrinting
         public void AddRange(IEnumerable<Page> pages) { foreach (var p in pages.ToList()) Add(p); }
     }
 
+    /// <summary>Changes a built document: pages of another document are appended as copies.</summary>
+    public class DocumentModifier
+    {
+        private readonly PrintingSystemBase ps;
+        internal DocumentModifier(PrintingSystemBase ps) { this.ps = ps; }
+        public void AddPages(IEnumerable<Page> pages)
+        {
+            foreach (var p in pages.ToList()) ps.Pages.Add(new Page(p.Lines) { Index = ps.Pages.Count });
+        }
+    }
+
     public class Document
     {
         private readonly PrintingSystemBase owner;

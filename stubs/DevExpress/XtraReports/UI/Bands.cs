@@ -114,13 +114,6 @@ namespace DevExpress.XtraReports.UI
         /// <summary>A field of the row this report (or detail report) is printing now.</summary>
         public object GetCurrentColumnValue(string columnName) => current?.FieldOf(currentRow, columnName);
 
-        /// <summary>Finds a control by name in all bands (nested when asked).</summary>
-        public XRControl FindControl(string name, bool ignoreCase)
-        {
-            var cmp = ignoreCase ? StringComparison.OrdinalIgnoreCase : StringComparison.Ordinal;
-            return AllControls<XRControl>().FirstOrDefault(c => string.Equals(c.Name, name, cmp));
-        }
-
         public IEnumerable<T> AllControls<T>() where T : XRControl
         {
             foreach (var band in Bands)
@@ -130,7 +123,7 @@ namespace DevExpress.XtraReports.UI
             }
         }
 
-        private static IEnumerable<XRControl> Walk(XRControl parent)
+        internal static IEnumerable<XRControl> Walk(XRControl parent)
         {
             var children = parent.Controls.Cast<XRControl>().ToList();
             if (parent is Band b) children.AddRange(b.SubBands);

@@ -155,6 +155,13 @@ namespace DevExpress.XtraReports.UI
         public XtraReport RootReport { get { XtraReport r = null; for (var c = this; c != null; c = c.Parent) if (c is XtraReport x) r = x; return r; } }
         public XtraReportBase Report { get { for (var c = Parent; c != null; c = c.Parent) if (c is XtraReportBase r) return r; return this as XtraReportBase; } }
 
+        /// <summary>Finds a control by name among this control's children, at any depth (bands and sub-bands included).</summary>
+        public XRControl FindControl(string name, bool ignoreCase)
+        {
+            var cmp = ignoreCase ? StringComparison.OrdinalIgnoreCase : StringComparison.Ordinal;
+            return XtraReportBase.Walk(this).FirstOrDefault(c => string.Equals(c.Name, name, cmp));
+        }
+
         public event CancelEventHandler BeforePrint;
         public event EventHandler AfterPrint;
 
@@ -348,6 +355,8 @@ namespace DevExpress.XtraReports.UI
     {
         public object Source { get; set; }
         public string SourceUrl { get; set; }
+        /// <summary>Whether the PDF's pages print as pages of their own rather than inside the band (kept).</summary>
+        public bool GenerateOwnPages { get; set; }
     }
 
     public class XRControlStyle : Component

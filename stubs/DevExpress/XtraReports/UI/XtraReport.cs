@@ -71,8 +71,24 @@ namespace DevExpress.XtraReports.UI
         public void CreateDocument() => CreateDocument(false);
         public void CreateDocument(bool buildPagesInBackground)
         {
+            building = true;
             try { PrintingSystem.SetLines(BuildLines()); }
             catch (Exception ex) when (PrintingSystem.RaiseCreateDocumentException(ex)) { }
+            finally { building = false; }
+            var modifications = pendingModifications.ToList();
+            pendingModifications.Clear();
+            foreach (var m in modifications) m(new DocumentModifier(PrintingSystem));
+        }
+
+        private bool building;
+        private readonly List<Action<DocumentModifier>> pendingModifications = new List<Action<DocumentModifier>>();
+        /// <summary>Changes the built document (adds pages); asked while the document is being built, it runs once the pages are there.</summary>
+        public void ModifyDocument(Action<DocumentModifier> modify)
+        {
+            if (modify == null) return;
+            if (building) { pendingModifications.Add(modify); return; }
+            EnsureDocument();
+            modify(new DocumentModifier(PrintingSystem));
         }
 
         private void EnsureDocument() { if (Pages.Count == 0) CreateDocument(); }
