@@ -28,10 +28,9 @@ namespace DevExpress.XtraEditors.Controls
         public FormatType FormatType { get; set; }
         public string FormatString { get; set; } = "";
         public HorzAlignment Alignment { get; set; }
-        public ColumnSortOrder SortOrder { get; set; }
+        public DevExpress.Data.ColumnSortOrder SortOrder { get; set; }
     }
 
-    public enum ColumnSortOrder { None, Ascending, Descending }
 
     public class LookUpColumnInfoCollection : Collection<LookUpColumnInfo>
     {

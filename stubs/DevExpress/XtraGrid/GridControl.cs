@@ -285,6 +285,19 @@ namespace DevExpress.XtraGrid
             get => Math.Max(0, grid.FirstDisplayedScrollingRowIndex);
             set { if (value >= 0 && value < grid.RowCount) try { grid.FirstDisplayedScrollingRowIndex = value; } catch (InvalidOperationException) { } }
         }
+        /// <summary>How far the columns are scrolled to the side, in pixels.</summary>
+        internal int LeftCoord { get => grid.HorizontalScrollingOffset; set => grid.HorizontalScrollingOffset = Math.Max(0, value); }
+        internal void MakeColumnVisible(GridColumn c)
+        {
+            int i = shownColumns.IndexOf(c);
+            if (i < 0 || grid.RowCount == 0 || grid.GetColumnDisplayRectangle(i, true).Width == grid.Columns[i].Width) return;
+            try { grid.FirstDisplayedScrollingColumnIndex = i; } catch (InvalidOperationException) { }
+        }
+        internal void RefreshCell(int rowHandle, GridColumn c)
+        {
+            int i = shownColumns.IndexOf(c);
+            if (i >= 0 && rowHandle >= 0 && rowHandle < grid.RowCount) grid.InvalidateCell(i, rowHandle);
+        }
         internal int NewItemRowIndex => hasNewItemRow ? View?.RowCount ?? -1 : -1;
         internal int ColumnHeaderHeight => grid.ColumnHeadersVisible ? grid.ColumnHeadersHeight : 0;
         /// <summary>The column header band across the grid, and the width its shown columns take.</summary>
@@ -506,6 +519,7 @@ namespace DevExpress.XtraGrid
             grid.Resize += (s, e) => { if (filterRow.Visible) LayoutFilterRow(); };
             grid.MouseWheel += (s, e) => { var de = ToControl(e); mainView?.RaiseMouseWheel(de); OnMouseWheel(de); };
             grid.Scroll += (s, e) => { if (e.ScrollOrientation == ScrollOrientation.VerticalScroll) (mainView as GridView)?.RaiseTopRowChanged(grid.FirstDisplayedScrollingRowIndex); };
+            grid.Scroll += (s, e) => { if (e.ScrollOrientation == ScrollOrientation.HorizontalScroll) (mainView as GridView)?.RaiseLeftCoordChanged(); };
             grid.CellErrorTextNeeded += (s, e) => { if (mainView is GridView gv && e.RowIndex >= 0) e.ErrorText = gv.GetCellError(e.RowIndex, ColumnAt(e.ColumnIndex)); };
             grid.Paint += (s, e) =>
             {

@@ -105,6 +105,8 @@ namespace DevExpress.XtraTab
         public new XtraTabPageCollection TabPages { get; }
         public PageAppearance AppearancePage { get; } = new PageAppearance();
         public new AppearanceObject Appearance { get; } = new AppearanceObject();
+        /// <summary>The space inside the control around its pages (the control's padding, not the tab caption spacing).</summary>
+        public new Padding Padding { get => ((Control)this).Padding; set => ((Control)this).Padding = value; }
         public XtraEditors.Controls.BorderStyles BorderStyle { get; set; }
         public XtraEditors.Controls.BorderStyles BorderStylePage { get; set; }
         public TabPageImagePosition PageImagePosition { get; set; }

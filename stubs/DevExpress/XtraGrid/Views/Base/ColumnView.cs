@@ -473,7 +473,7 @@ namespace DevExpress.XtraGrid.Views.Base
         public void MoveBy(int delta) => FocusedRowHandle = Math.Max(0, Math.Min(RowCount - 1, FocusedRowHandle + delta));
         public void MakeRowVisible(int rowHandle) => GridControl?.MakeRowVisible(rowHandle);
         public void MakeRowVisible(int rowHandle, bool invalidate) => MakeRowVisible(rowHandle);
-        public void MakeColumnVisible(GridColumn column) { }
+        public void MakeColumnVisible(GridColumn column) => GridControl?.MakeColumnVisible(column);
 
         internal void OnGridFocus(int rowHandle, GridColumn column)
         {

@@ -79,9 +79,25 @@ namespace DevExpress.XtraGrid.Views.Grid
     public class RowIndicatorCustomDrawEventArgs : CustomDrawEventArgs
     {
         public RowIndicatorCustomDrawEventArgs(Graphics g, Rectangle bounds, AppearanceObject appearance, int rowHandle)
-            : base(g, bounds, appearance) { RowHandle = rowHandle; Info = new IndicatorObjectInfoArgs(); }
+            : base(g, bounds, appearance) { RowHandle = rowHandle; Info = new IndicatorObjectInfoArgs(); Painter = new IndicatorPainter(this); }
         public int RowHandle { get; }
         public IndicatorObjectInfoArgs Info { get; }
+        public IndicatorPainter Painter { get; }
+    }
+
+    /// <summary>Draws a row indicator cell as described by its info: the header background and the info's text.</summary>
+    public class IndicatorPainter
+    {
+        private readonly RowIndicatorCustomDrawEventArgs e;
+        internal IndicatorPainter(RowIndicatorCustomDrawEventArgs e) { this.e = e; }
+        public void DrawObject(IndicatorObjectInfoArgs info)
+        {
+            if (e.Graphics == null) return;
+            e.Graphics.FillRectangle(SystemBrushes.Control, e.Bounds);
+            ControlPaint.DrawBorder(e.Graphics, e.Bounds, SystemColors.ControlDark, ButtonBorderStyle.Solid);
+            if (!string.IsNullOrEmpty(info?.DisplayText))
+                TextRenderer.DrawText(e.Graphics, info.DisplayText, e.Appearance?.Font ?? Control.DefaultFont, e.Bounds, SystemColors.ControlText, TextFormatFlags.HorizontalCenter | TextFormatFlags.VerticalCenter);
+        }
     }
     public delegate void RowIndicatorCustomDrawEventHandler(object sender, RowIndicatorCustomDrawEventArgs e);
     public class IndicatorObjectInfoArgs

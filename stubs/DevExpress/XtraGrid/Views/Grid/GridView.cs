@@ -86,6 +86,16 @@ namespace DevExpress.XtraGrid.Views.Grid
         internal void RaiseCustomDrawEmptyForeground(CustomDrawEventArgs e) => CustomDrawEmptyForeground?.Invoke(this, e);
         internal bool HasEmptyForeground => CustomDrawEmptyForeground != null;
         internal void RaiseTopRowChanged(int top) { TopRowIndex = top; TopRowChanged?.Invoke(this, EventArgs.Empty); }
+        public event EventHandler LeftCoordChanged;
+        internal void RaiseLeftCoordChanged() => LeftCoordChanged?.Invoke(this, EventArgs.Empty);
+        /// <summary>The columns' horizontal scroll position in pixels; setting it scrolls.</summary>
+        public int LeftCoord
+        {
+            get => GridControl?.LeftCoord ?? 0;
+            set { if (GridControl == null || GridControl.LeftCoord == value) return; GridControl.LeftCoord = value; RaiseLeftCoordChanged(); }
+        }
+        /// <summary>Repaints one cell.</summary>
+        public void RefreshRowCell(int rowHandle, GridColumn column) => GridControl?.RefreshCell(rowHandle, column);
         public override void LayoutChanged() { base.LayoutChanged(); if (!IsLocked) Layout?.Invoke(this, EventArgs.Empty); }
         internal override void OnColumnAdded(GridColumn column) { base.OnColumnAdded(column); ColumnChanged?.Invoke(this, EventArgs.Empty); }
         internal bool HasCustomDrawCell => CustomDrawCell != null;
