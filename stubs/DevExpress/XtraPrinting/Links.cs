@@ -83,6 +83,13 @@ namespace DevExpress.XtraPrinting
     public class PageInfoBrick : TextBrick
     {
         public BrickAlignment Alignment { get; set; }
+        public PageInfo PageInfo { get; set; }
+        /// <summary>The text's format: {0} the value (page number or date), {1} the page count.</summary>
+        public string Format { get; set; }
+        /// <summary>A date prints in its format; page numbers are not known while areas are built, so they print nothing.</summary>
+        internal override string PlainText =>
+            !string.IsNullOrEmpty(Text) ? Text
+            : PageInfo == PageInfo.DateTime ? string.Format(string.IsNullOrEmpty(Format) ? "{0:g}" : Format, DateTime.Now) : null;
     }
 
     /// <summary>Collects the bricks drawn in one area.</summary>
