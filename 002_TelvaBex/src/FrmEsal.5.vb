@@ -1,3 +1,4 @@
+Imports DevExpress.XtraEditors
 Imports TelvaBex.TelvaBexModule.A_NAMER_CURENCY
 Imports TelvaBex.TelvaBexModule.A_NAMER_CURENCY.NumberToCurrency
 Imports TelvaBex.TelvaBexModule.A_NAMER
