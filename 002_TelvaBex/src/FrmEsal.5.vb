@@ -1,4 +1,3 @@
-Imports DevExpress.XtraEditors
 Imports TelvaBex.TelvaBexModule.A_NAMER_CURENCY
 Imports TelvaBex.TelvaBexModule.A_NAMER_CURENCY.NumberToCurrency
 Imports TelvaBex.TelvaBexModule.A_NAMER

@@ -1,4 +1,3 @@
-Imports DevExpress.XtraEditors
 Imports System.Data.SqlClient
 Partial Public Class FrmItem
     Inherits DevExpress.XtraEditors.XtraForm

@@ -1,4 +1,3 @@
-Imports DevExpress.XtraEditors
 #Disable Warning BC42016 ' تعارض النوع "Object" مع النوع "DateTime".
 #Disable Warning BC42016 ' تعارض النوع "Object" مع النوع "String".
 #Disable Warning BC42016 ' تعارض النوع "Object" مع النوع "String".
