@@ -1,4 +1,3 @@
-Imports DevExpress.XtraEditors
 Partial Public Class FrmSheet
     Inherits DevExpress.XtraEditors.XtraForm
 

@@ -1,4 +1,3 @@
-Imports DevExpress.XtraEditors
 Imports DevExpress.Skins
 Imports Newtonsoft.Json
 

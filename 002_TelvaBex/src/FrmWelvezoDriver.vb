@@ -1,4 +1,3 @@
-Imports DevExpress.XtraEditors
 Imports System.Drawing.Printing
 Imports DevExpress.XtraEditors.Controls
 Imports DevExpress.XtraGrid
