@@ -169,11 +169,24 @@ namespace DevExpress.XtraEditors
 
         protected override void ApplyProperties() { base.ApplyProperties(); RebuildButtons(); }
 
+        /// <summary>The shown buttons with their bounds in this editor.</summary>
+        public override ViewInfo.BaseEditViewInfo GetViewInfo()
+        {
+            var info = new ViewInfo.ButtonEditViewInfo(this);
+            foreach (Control c in buttonsPanel.Controls)
+            {
+                if (!(c.Tag is EditorButton b)) continue;
+                var args = new ViewInfo.EditorButtonObjectInfoArgs(b, new Rectangle(buttonsPanel.Left + c.Left, buttonsPanel.Top + c.Top, c.Width, c.Height));
+                (b.IsLeft ? info.LeftButtons : info.RightButtons).Add(args);
+            }
+            return info;
+        }
+
         private void RebuildButtons()
         {
             if (buttonsPanel == null) return;
             buttonsPanel.Controls.Clear();
-            foreach (var b in Properties.Buttons)
+            foreach (EditorButton b in Properties.Buttons)
             {
                 if (!b.Visible) continue;
                 var btn = new Button { Text = Glyph(b), Enabled = b.Enabled, Width = b.Width > 0 ? b.Width : 20, Height = 20, Margin = Padding.Empty, FlatStyle = FlatStyle.Flat, TabStop = false, Tag = b };

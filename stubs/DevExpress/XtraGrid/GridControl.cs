@@ -15,7 +15,7 @@ using DevExpress.XtraGrid.Views.Grid.ViewInfo;
 
 namespace DevExpress.XtraGrid
 {
-    public class GridControl : UserControl, ISupportInitialize
+    public class GridControl : DevExpress.XtraEditors.Container.EditorContainer
     {
         public const int InvalidRowHandle = int.MinValue;
         public const int NewItemRowHandle = int.MinValue + 1;
@@ -23,7 +23,7 @@ namespace DevExpress.XtraGrid
 
         readonly DataGridView grid;
         readonly Label footer;
-        readonly TextBox findBox;
+        readonly DevExpress.XtraGrid.Controls.FindControl findBox;
         readonly Panel filterRow = new Panel { Dock = DockStyle.Top, Height = 22, Visible = false };
         BaseView mainView;
         object dataSource;
@@ -41,7 +41,7 @@ namespace DevExpress.XtraGrid
                 EditMode = DataGridViewEditMode.EditProgrammatically, ReadOnly = true,
             };
             footer = new Label { Dock = DockStyle.Bottom, Height = 22, Visible = false, TextAlign = ContentAlignment.MiddleLeft };
-            findBox = new TextBox { Dock = DockStyle.Top, Visible = false };
+            findBox = new DevExpress.XtraGrid.Controls.FindControl { Dock = DockStyle.Top, Visible = false };
             Controls.Add(grid);
             Controls.Add(footer);
             Controls.Add(filterRow);
@@ -49,7 +49,7 @@ namespace DevExpress.XtraGrid
             ViewCollection = new ViewRepositoryCollection(this);
             LevelTree = new GridLevelTree(this);
             HookGrid();
-            findBox.TextChanged += (s, e) => (mainView as ColumnView)?.ApplyFindFilter(findBox.Text);
+            findBox.FindEdit.MaskBox.TextChanged += (s, e) => (mainView as ColumnView)?.ApplyFindFilter(findBox.FindEdit.Text);
             MainView = defaultView = new GridView();
         }
         BaseView defaultView;
@@ -73,7 +73,6 @@ namespace DevExpress.XtraGrid
         public ViewRepositoryCollection ViewCollection { get; }
         public GridLevelTree LevelTree { get; }
         public ControlNavigator EmbeddedNavigator { get; } = new ControlNavigator();
-        public DevExpress.XtraEditors.Repository.RepositoryItemCollection RepositoryItems { get; } = new DevExpress.XtraEditors.Repository.RepositoryItemCollection();
         public DevExpress.Utils.ToolTipController ToolTipController { get; set; }
         public DevExpress.LookAndFeel.UserLookAndFeel LookAndFeel { get; } = new DevExpress.LookAndFeel.UserLookAndFeel();
         public bool IsPrinting => false;
@@ -92,8 +91,8 @@ namespace DevExpress.XtraGrid
         public string DataMember { get => dataMember; set { dataMember = value ?? ""; if (dataSource != null) (mainView as ColumnView)?.SetDataSource(dataSource); } }
         public event EventHandler DataSourceChanged;
 
-        public void BeginInit() { updateLock++; }
-        public void EndInit() { if (updateLock > 0) updateLock--; SyncView(); }
+        public override void BeginInit() { updateLock++; }
+        public override void EndInit() { if (updateLock > 0) updateLock--; SyncView(); }
         public void BeginUpdate() { updateLock++; }
         public void EndUpdate() { if (updateLock > 0) updateLock--; SyncView(); }
         public void ForceInitialize() => SyncView();
@@ -175,7 +174,7 @@ namespace DevExpress.XtraGrid
                 findBox.Visible = cv.OptionsFind.AlwaysVisible || (gv?.IsFindPanelVisible ?? false);
                 filterRow.Visible = gv != null && gv.OptionsView.ShowAutoFilterRow;
                 if (filterRow.Visible) LayoutFilterRow();
-                bool allowAdd = gv != null && gv.OptionsView.NewItemRowPosition != NewItemRowPosition.None && editable && cv.OptionsBehavior.AllowAddRows;
+                bool allowAdd = gv != null && gv.OptionsView.NewItemRowPosition != NewItemRowPosition.None && editable && cv.OptionsBehavior.AllowAddRows != DefaultBoolean.False;
                 hasNewItemRow = allowAdd;
                 int count = cv.RowCount + (allowAdd ? 1 : 0);
                 if (grid.RowCount != count)
@@ -286,8 +285,26 @@ namespace DevExpress.XtraGrid
             get => Math.Max(0, grid.FirstDisplayedScrollingRowIndex);
             set { if (value >= 0 && value < grid.RowCount) try { grid.FirstDisplayedScrollingRowIndex = value; } catch (InvalidOperationException) { } }
         }
+        /// <summary>How far the columns are scrolled to the side, in pixels.</summary>
+        internal int LeftCoord { get => grid.HorizontalScrollingOffset; set => grid.HorizontalScrollingOffset = Math.Max(0, value); }
+        internal void MakeColumnVisible(GridColumn c)
+        {
+            int i = shownColumns.IndexOf(c);
+            if (i < 0 || grid.RowCount == 0 || grid.GetColumnDisplayRectangle(i, true).Width == grid.Columns[i].Width) return;
+            try { grid.FirstDisplayedScrollingColumnIndex = i; } catch (InvalidOperationException) { }
+        }
+        internal void RefreshCell(int rowHandle, GridColumn c)
+        {
+            int i = shownColumns.IndexOf(c);
+            if (i >= 0 && rowHandle >= 0 && rowHandle < grid.RowCount) grid.InvalidateCell(i, rowHandle);
+        }
         internal int NewItemRowIndex => hasNewItemRow ? View?.RowCount ?? -1 : -1;
         internal int ColumnHeaderHeight => grid.ColumnHeadersVisible ? grid.ColumnHeadersHeight : 0;
+        /// <summary>The column header band across the grid, and the width its shown columns take.</summary>
+        internal Rectangle GetColumnPanel() { var r = grid.DisplayRectangle; return new Rectangle(r.Left, r.Top, r.Width, ColumnHeaderHeight); }
+        internal int ColumnPanelWidth => grid.Columns.Cast<DataGridViewColumn>().Where(c => c.Visible).Sum(c => c.Width);
+        internal int ContentHeight => ColumnHeaderHeight + grid.RowCount * grid.RowTemplate.Height + (footer.Visible ? footer.Height : 0)
+            + (findBox.Visible ? findBox.Height : 0) + (filterRow.Visible ? filterRow.Height : 0);
         internal Rectangle GetRowsArea()
         {
             var r = grid.DisplayRectangle;
@@ -373,6 +390,20 @@ namespace DevExpress.XtraGrid
                     e.Handled = ia.Handled;
                     return;
                 }
+                if (e.RowIndex == -1 && e.ColumnIndex >= 0 && mainView is GridView gh && gh.HasCustomDrawColumnHeader && ColumnAt(e.ColumnIndex) is GridColumn hc)
+                {
+                    // The handler may draw the header itself (Handled) or change the caption that is drawn.
+                    var ha = new ColumnHeaderCustomDrawEventArgs(e.Graphics, e.CellBounds, new AppearanceObject { Font = e.CellStyle.Font, ForeColor = e.CellStyle.ForeColor }, hc);
+                    gh.RaiseCustomDrawColumnHeader(ha);
+                    if (!ha.Handled && ha.Info.Caption != Convert.ToString(e.FormattedValue))
+                    {
+                        e.PaintBackground(e.CellBounds, true);
+                        TextRenderer.DrawText(e.Graphics, ha.Info.Caption, e.CellStyle.Font, e.CellBounds, e.CellStyle.ForeColor, TextFormatFlags.HorizontalCenter | TextFormatFlags.VerticalCenter);
+                        ha.Handled = true;
+                    }
+                    e.Handled = ha.Handled;
+                    return;
+                }
                 if (!(mainView is GridView gv) || !gv.HasCustomDrawCell || e.RowIndex < 0 || e.RowIndex >= gv.RowCount) return;
                 var c = ColumnAt(e.ColumnIndex);
                 if (c == null) return;
@@ -443,7 +474,7 @@ namespace DevExpress.XtraGrid
             grid.ColumnHeaderMouseClick += (s, e) =>
             {
                 var c = ColumnAt(e.ColumnIndex);
-                if (e.Button != MouseButtons.Left || c == null || !c.OptionsColumn.AllowSort || (mainView is GridView g && !g.OptionsCustomization.AllowSort)) return;
+                if (e.Button != MouseButtons.Left || c == null || c.OptionsColumn.AllowSort == DefaultBoolean.False || (mainView is GridView g && !g.OptionsCustomization.AllowSort)) return;
                 var cv = View;
                 cv.BeginUpdate();
                 var next = c.SortOrder == DevExpress.Data.ColumnSortOrder.Ascending ? DevExpress.Data.ColumnSortOrder.Descending : DevExpress.Data.ColumnSortOrder.Ascending;
@@ -488,6 +519,7 @@ namespace DevExpress.XtraGrid
             grid.Resize += (s, e) => { if (filterRow.Visible) LayoutFilterRow(); };
             grid.MouseWheel += (s, e) => { var de = ToControl(e); mainView?.RaiseMouseWheel(de); OnMouseWheel(de); };
             grid.Scroll += (s, e) => { if (e.ScrollOrientation == ScrollOrientation.VerticalScroll) (mainView as GridView)?.RaiseTopRowChanged(grid.FirstDisplayedScrollingRowIndex); };
+            grid.Scroll += (s, e) => { if (e.ScrollOrientation == ScrollOrientation.HorizontalScroll) (mainView as GridView)?.RaiseLeftCoordChanged(); };
             grid.CellErrorTextNeeded += (s, e) => { if (mainView is GridView gv && e.RowIndex >= 0) e.ErrorText = gv.GetCellError(e.RowIndex, ColumnAt(e.ColumnIndex)); };
             grid.Paint += (s, e) =>
             {
@@ -533,7 +565,7 @@ namespace DevExpress.XtraGrid
             if (!e.Handled) OnKeyDown(e);
             var cv = View;
             if (e.Handled || cv == null) return;
-            if (e.KeyCode == Keys.Delete && e.Control && cv.OptionsBehavior.AllowDeleteRows && cv.OptionsBehavior.Editable && !cv.OptionsBehavior.ReadOnly)
+            if (e.KeyCode == Keys.Delete && e.Control && cv.OptionsBehavior.AllowDeleteRows != DefaultBoolean.False && cv.OptionsBehavior.Editable && !cv.OptionsBehavior.ReadOnly)
             { cv.DeleteRow(cv.FocusedRowHandle); e.Handled = true; }
             else if (e.KeyCode == Keys.F2 && grid.CurrentCell != null)
                 e.Handled = ShowInplaceEditor(grid.CurrentCell.RowIndex, ColumnAt(grid.CurrentCell.ColumnIndex), null);
@@ -727,11 +759,18 @@ namespace DevExpress.XtraGrid
         public void AddRange(GridLevelNode[] nodes) { foreach (var n in nodes) Add(n); }
     }
 
-    /// <summary>The grid's record navigator: kept settings only.</summary>
-    public class ControlNavigator
+    /// <summary>The grid's record navigator: a style control whose settings are kept (it is not placed on the grid).</summary>
+    public class ControlNavigator : DevExpress.XtraEditors.BaseStyleControl
     {
-        public AppearanceObject Appearance { get; } = new AppearanceObject();
-        public Padding Margin { get; set; }
-        public bool Visible { get; set; } = true;
+    }
+}
+
+namespace DevExpress.XtraGrid.Controls
+{
+    /// <summary>The grid's find panel: the box whose text filters the rows.</summary>
+    public class FindControl : Panel
+    {
+        public FindControl() { Height = 24; Controls.Add(FindEdit); }
+        public DevExpress.XtraEditors.TextEdit FindEdit { get; } = new DevExpress.XtraEditors.TextEdit { Dock = DockStyle.Fill };
     }
 }

@@ -23,6 +23,17 @@ namespace DevExpress.XtraPrinting
         public void AddRange(IEnumerable<Page> pages) { foreach (var p in pages.ToList()) Add(p); }
     }
 
+    /// <summary>Changes a built document: pages of another document are appended as copies.</summary>
+    public class DocumentModifier
+    {
+        private readonly PrintingSystemBase ps;
+        internal DocumentModifier(PrintingSystemBase ps) { this.ps = ps; }
+        public void AddPages(IEnumerable<Page> pages)
+        {
+            foreach (var p in pages.ToList()) ps.Pages.Add(new Page(p.Lines) { Index = ps.Pages.Count });
+        }
+    }
+
     public class Document
     {
         private readonly PrintingSystemBase owner;
@@ -37,7 +48,23 @@ namespace DevExpress.XtraPrinting
     public class PrintPreviewOptions { public string DefaultFileName { get; set; } = "Document"; }
     public class ExportOptions { public PrintPreviewOptions PrintPreview { get; } = new PrintPreviewOptions(); }
     public class ExportOptionsBase { }
-    public class PdfExportOptions : ExportOptionsBase { }
+    public class PdfDocumentOptions
+    {
+        public string Author { get; set; } = "";
+        public string Title { get; set; } = "";
+        public string Subject { get; set; } = "";
+    }
+    /// <summary>The document information written into the PDF's Info entry.</summary>
+    public class PdfExportOptions : ExportOptionsBase { public PdfDocumentOptions DocumentOptions { get; } = new PdfDocumentOptions(); }
+    public class TextExportOptions : ExportOptionsBase
+    {
+        public System.Text.Encoding Encoding { get; set; } = System.Text.Encoding.UTF8;
+    }
+    /// <summary>XLSX export options with the export type (the stand-in writes the same sheet for either type).</summary>
+    public class XlsxExportOptionsEx : XlsxExportOptions
+    {
+        public DevExpress.Export.ExportType ExportType { get; set; }
+    }
     public class XlsxExportOptions : ExportOptionsBase
     {
         public TextExportMode TextExportMode { get; set; }
@@ -62,6 +89,10 @@ namespace DevExpress.XtraPrinting
         public XtraPageSettings PageSettings { get; } = new XtraPageSettings();
         public bool ShowMarginsWarning { get; set; } = true;
         public bool ShowPrintStatusDialog { get; set; } = true;
+        /// <summary>The handlers the preview's commands go to while they are added.</summary>
+        internal List<ICommandHandler> CommandHandlers { get; } = new List<ICommandHandler>();
+        public void AddCommandHandler(ICommandHandler handler) { if (handler != null && !CommandHandlers.Contains(handler)) CommandHandlers.Add(handler); }
+        public void RemoveCommandHandler(ICommandHandler handler) { CommandHandlers.Remove(handler); }
         public event EventHandler AfterBuildPages;
         public event EventHandler<ExceptionEventArgs> CreateDocumentException;
 
@@ -95,12 +126,19 @@ namespace DevExpress.XtraPrinting
         public void ExportToPdf(string path) => ExportToPdf(path, null);
         public void ExportToPdf(string path, PdfExportOptions options) { using (var fs = File.Create(path)) ExportToPdf(fs, options); }
         public void ExportToPdf(Stream stream) => ExportToPdf(stream, null);
-        public void ExportToPdf(Stream stream, PdfExportOptions options) => PlainExport.WritePdf(Pages, stream);
+        public void ExportToPdf(Stream stream, PdfExportOptions options) => PlainExport.WritePdf(Pages, stream, options?.DocumentOptions);
         public void ExportToXlsx(string path) => ExportToXlsx(path, null);
         public void ExportToXlsx(string path, XlsxExportOptions options) { using (var fs = File.Create(path)) ExportToXlsx(fs, options); }
         public void ExportToXlsx(Stream stream) => ExportToXlsx(stream, null);
         public void ExportToXlsx(Stream stream, XlsxExportOptions options) => PlainExport.WriteXlsx(AllLines(), stream, options?.SheetName);
         public void ExportToText(string path) => File.WriteAllLines(path, AllLines());
+        /// <summary>The document's lines, in the options' encoding.</summary>
+        public void ExportToText(Stream stream, TextExportOptions options)
+        {
+            var writer = new StreamWriter(stream, options?.Encoding ?? System.Text.Encoding.UTF8);
+            foreach (var line in AllLines()) writer.WriteLine(line);
+            writer.Flush();
+        }
 
         public void Print() => Print(PageSettings.PrinterName);
         public void Print(string printerName) => PlainExport.Print(this, printerName, false);

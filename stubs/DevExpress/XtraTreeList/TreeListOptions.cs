@@ -14,7 +14,8 @@ namespace DevExpress.XtraTreeList
     public enum DrawFocusRectStyle { None, CellFocus, RowFocus, RowFullFocus }
     public enum FindMode { Default, Always, FindClick }
     public enum FilterMode { Default, Standard, Smart, Extended, ParentBranch, EntireBranch, Matches }
-    public enum ShowFilterPanelMode { Default, ShowAlways, Never }
+    public enum AutoFilterCondition { Default, Like, Equals, Contains, BeginsWith, EndsWith }
+    public enum DefaultNodeCheckBoxStyle { Default, Check, Radio }
     public enum HitInfoType { None, Cell, Row, Column, ColumnEdge, Button, StateImage, SelectImage, NodeCheckBox, RowIndicator, Empty, VScrollBar, HScrollBar, FilterPanel, AutoFilterRow }
 
     public class TreeListOptionsView
@@ -30,8 +31,8 @@ namespace DevExpress.XtraTreeList
         public bool EnableAppearanceEvenRow { get; set; }
         public bool EnableAppearanceOddRow { get; set; }
         public DrawFocusRectStyle FocusRectStyle { get; set; }
-        public ShowFilterPanelMode ShowFilterPanelMode { get; set; }
-        public DevExpress.XtraEditors.Controls.CheckBoxStyle CheckBoxStyle { get; set; }
+        public DevExpress.XtraGrid.Views.Base.ShowFilterPanelMode ShowFilterPanelMode { get; set; }
+        public DefaultNodeCheckBoxStyle CheckBoxStyle { get; set; }
     }
 
     public class TreeListOptionsBehavior
@@ -60,7 +61,7 @@ namespace DevExpress.XtraTreeList
         public bool ShowFindButton { get; set; } = true;
         public bool ShowClearButton { get; set; } = true;
         public bool ShowCloseButton { get; set; } = true;
-        public bool ExpandNodesOnSearch { get; set; } = true;
+        public DevExpress.Utils.DefaultBoolean ExpandNodesOnSearch { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public string FindNullPrompt { get; set; } = "";
         public string FindFilterColumns { get; set; } = "*";
         public FindMode FindMode { get; set; }
@@ -84,7 +85,7 @@ namespace DevExpress.XtraTreeList
 
     public class TreeListOptionsFilter
     {
-        public bool AllowAutoFilterConditionChange { get; set; } = true;
+        public DevExpress.Utils.DefaultBoolean AllowAutoFilterConditionChange { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public bool ExpandNodesOnFiltering { get; set; }
         public FilterMode FilterMode { get; set; }
     }
@@ -97,9 +98,8 @@ namespace DevExpress.XtraTreeList
         public bool AllowColumnResizing { get; set; } = true;
     }
 
-    public class TreeListOptionsLayout
+    public class TreeListOptionsLayout : OptionsLayoutBase
     {
-        public string LayoutVersion { get; set; } = "";
     }
 
     public class TreeListAppearanceCollection

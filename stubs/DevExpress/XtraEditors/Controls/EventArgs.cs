@@ -51,15 +51,21 @@ namespace DevExpress.XtraEditors.Controls
     }
     public delegate void ClosedEventHandler(object sender, ClosedEventArgs e);
 
-    public class InvalidValueExceptionEventArgs : EventArgs
+    /// <summary>An editor error: its text and what the editor does about it.</summary>
+    public class ExceptionEventArgs : EventArgs
     {
-        public InvalidValueExceptionEventArgs(string errorText, Exception exception, object value) { ErrorText = errorText; Exception = exception; Value = value; }
+        public ExceptionEventArgs(string errorText, Exception exception) { ErrorText = errorText; Exception = exception; }
         public string ErrorText { get; set; }
         public Exception Exception { get; }
-        public object Value { get; }
         public ExceptionMode ExceptionMode { get; set; }
         public string WindowCaption { get; set; }
         public string WindowText { get; set; }
+    }
+
+    public class InvalidValueExceptionEventArgs : ExceptionEventArgs
+    {
+        public InvalidValueExceptionEventArgs(string errorText, Exception exception, object value) : base(errorText, exception) { Value = value; }
+        public object Value { get; }
     }
     public delegate void InvalidValueExceptionEventHandler(object sender, InvalidValueExceptionEventArgs e);
 
@@ -77,6 +83,8 @@ namespace DevExpress.XtraEditors.Controls
         public string SearchText { get; set; }
         public object Criteria { get; set; }
         public bool Handled { get; set; }
+        /// <summary>True: only Criteria filters the popup, the typed text does not.</summary>
+        public bool SuppressSearchCriteria { get; set; }
     }
     public delegate void PopupFilterEventHandler(object sender, PopupFilterEventArgs e);
 

@@ -3,6 +3,7 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.ComponentModel;
+using System.Linq;
 using DevExpress.XtraGrid.Views.Base;
 
 namespace DevExpress.XtraGrid.Columns
@@ -50,13 +51,19 @@ namespace DevExpress.XtraGrid.Columns
         {
             get
             {
-                if (UnboundType != DevExpress.Data.UnboundColumnType.Bound) return DevExpress.Data.UnboundTypes.ToType(UnboundType);
+                if (UnboundType != DevExpress.Data.UnboundColumnType.Bound) return unboundDataType ?? DevExpress.Data.UnboundTypes.ToType(UnboundType);
                 return view?.GetFieldType(FieldName) ?? typeof(object);
             }
         }
 
         public DevExpress.Data.UnboundColumnType UnboundType { get; set; }
-        public DevExpress.Data.UnboundColumnType UnboundDataType { get => UnboundType; set => UnboundType = value; }
+        /// <summary>The unbound column's value type; setting it makes the column unbound.</summary>
+        public Type UnboundDataType
+        {
+            get => UnboundType == DevExpress.Data.UnboundColumnType.Bound ? typeof(void) : unboundDataType ?? DevExpress.Data.UnboundTypes.ToType(UnboundType);
+            set { unboundDataType = value == typeof(void) ? null : value; UnboundType = unboundDataType == null ? DevExpress.Data.UnboundColumnType.Bound : DevExpress.Data.UnboundTypes.FromType(unboundDataType); }
+        }
+        Type unboundDataType;
         public string UnboundExpression { get; set; } = "";
 
         public DevExpress.Data.ColumnSortOrder SortOrder { get => sortOrder; set { sortOrder = value; if (value != DevExpress.Data.ColumnSortOrder.None && sortIndex < 0) sortIndex = 0; if (value == DevExpress.Data.ColumnSortOrder.None) sortIndex = -1; view?.OnDataChanged(); } }
@@ -65,6 +72,12 @@ namespace DevExpress.XtraGrid.Columns
         int sortIndex = -1;
         public int GroupIndex { get => groupIndex; set { groupIndex = value; view?.OnDataChanged(); } }
         int groupIndex = -1;
+        public string FieldNameSortGroup { get => fieldNameSortGroup; set { fieldNameSortGroup = value ?? ""; view?.OnDataChanged(); } }
+        string fieldNameSortGroup = "";
+        /// <summary>Format of the group row text ({0} caption, {1} value text, {2} summary).</summary>
+        public DevExpress.Utils.FormatInfo GroupFormat { get; } = new DevExpress.Utils.FormatInfo();
+        /// <summary>Groups the view by this column, after the columns already grouped.</summary>
+        public void Group() { if (groupIndex < 0) GroupIndex = view == null ? 0 : view.Columns.Cast<GridColumn>().Count(c => c.GroupIndex >= 0); }
 
         public string GetCaption() => string.IsNullOrEmpty(caption) ? SplitName(FieldName) : caption;
         static string SplitName(string field)
@@ -95,8 +108,15 @@ namespace DevExpress.XtraGrid.Columns
         /// <summary>The column's first total summary (made on first use).</summary>
         public GridColumnSummaryItem SummaryItem { get { if (Summary.Count == 0) Summary.Add(new GridColumnSummaryItem()); return Summary[0]; } }
 
-        public DevExpress.XtraEditors.Repository.RepositoryItem ColumnEdit { get; set; }
-        public string ColumnEditName => ColumnEdit?.Name ?? "";
+        DevExpress.XtraEditors.Repository.RepositoryItem columnEdit;
+        string columnEditName = "";
+        /// <summary>The column's editor; when only its name was given, the grid's repository item of that name.</summary>
+        public DevExpress.XtraEditors.Repository.RepositoryItem ColumnEdit
+        {
+            get => columnEdit ?? (columnEditName.Length == 0 ? null : view?.GridControl?.RepositoryItems.FirstOrDefault(r => r.Name == columnEditName));
+            set { columnEdit = value; columnEditName = value?.Name ?? ""; }
+        }
+        public string ColumnEditName { get => columnEdit?.Name ?? columnEditName; set { columnEditName = value ?? ""; if (columnEdit != null && columnEdit.Name != columnEditName) columnEdit = null; } }
 
         /// <summary>The value's text: through the column's editor when it has one (the column's format, when set, first).</summary>
         internal string FormatDisplayText(object value) =>
@@ -119,18 +139,18 @@ namespace DevExpress.XtraGrid.Columns
         public bool ReadOnly { get; set; }
         public bool AllowFocus { get; set; } = true;
         public bool AllowShowHide { get; set; } = true;
-        public bool AllowGroup { get; set; } = true;
+        public DevExpress.Utils.DefaultBoolean AllowGroup { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public bool AllowMove { get; set; } = true;
-        public bool AllowSort { get; set; } = true;
+        public DevExpress.Utils.DefaultBoolean AllowSort { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public bool AllowSize { get; set; } = true;
-        public bool AllowMerge { get; set; } = true;
+        public DevExpress.Utils.DefaultBoolean AllowMerge { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public bool AllowIncrementalSearch { get; set; } = true;
         public bool FixedWidth { get; set; }
         public bool ShowCaption { get; set; } = true;
         public bool ShowInCustomizationForm { get; set; } = true;
         public bool ShowInExpressionEditor { get; set; } = true;
         public bool TabStop { get; set; } = true;
-        public bool Printable { get; set; } = true;
+        public DevExpress.Utils.DefaultBoolean Printable { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
     }
 
     public class OptionsColumnFilter

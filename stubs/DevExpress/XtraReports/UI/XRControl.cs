@@ -23,7 +23,7 @@ namespace DevExpress.XtraReports.UI
     public enum XRColumnSortOrder { None, Ascending, Descending }
     public enum ReportUnit { HundredthsOfAnInch, TenthsOfAMillimeter, Pixels }
     public enum SummaryRunning { None, Group, Page, Report }
-    public enum SummaryFunc { Sum, Avg, Count, Min, Max, RecordNumber }
+    public enum SummaryFunc { Sum, Avg, Count, Min, Max, RecordNumber, Median }
     public enum BandKind { TopMargin, BottomMargin, ReportHeader, ReportFooter, PageHeader, PageFooter, GroupHeader, GroupFooter, Detail, DetailReport, SubBand }
 
     public class StylePriority
@@ -79,7 +79,7 @@ namespace DevExpress.XtraReports.UI
 
     public class XRBindingCollection : Collection<XRBinding> { }
 
-    public class Formatting
+    public class RuleFormatting
     {
         public Color BackColor { get; set; } = Color.Empty;
         public Color ForeColor { get; set; } = Color.Empty;
@@ -92,7 +92,7 @@ namespace DevExpress.XtraReports.UI
         public string Condition { get; set; }
         public string DataMember { get; set; }
         public object DataSource { get; set; }
-        public Formatting Formatting { get; } = new Formatting();
+        public RuleFormatting Formatting { get; } = new RuleFormatting();
     }
 
     public class FormattingRuleCollection : Collection<FormattingRule>
@@ -154,6 +154,13 @@ namespace DevExpress.XtraReports.UI
         public Band Band { get { for (var c = this; c != null; c = c.Parent) if (c is Band b) return b; return null; } }
         public XtraReport RootReport { get { XtraReport r = null; for (var c = this; c != null; c = c.Parent) if (c is XtraReport x) r = x; return r; } }
         public XtraReportBase Report { get { for (var c = Parent; c != null; c = c.Parent) if (c is XtraReportBase r) return r; return this as XtraReportBase; } }
+
+        /// <summary>Finds a control by name among this control's children, at any depth (bands and sub-bands included).</summary>
+        public XRControl FindControl(string name, bool ignoreCase)
+        {
+            var cmp = ignoreCase ? StringComparison.OrdinalIgnoreCase : StringComparison.Ordinal;
+            return XtraReportBase.Walk(this).FirstOrDefault(c => string.Equals(c.Name, name, cmp));
+        }
 
         public event CancelEventHandler BeforePrint;
         public event EventHandler AfterPrint;
@@ -348,6 +355,8 @@ namespace DevExpress.XtraReports.UI
     {
         public object Source { get; set; }
         public string SourceUrl { get; set; }
+        /// <summary>Whether the PDF's pages print as pages of their own rather than inside the band (kept).</summary>
+        public bool GenerateOwnPages { get; set; }
     }
 
     public class XRControlStyle : Component

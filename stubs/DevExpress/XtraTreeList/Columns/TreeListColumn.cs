@@ -31,7 +31,18 @@ namespace DevExpress.XtraTreeList.Columns
         public TreeListOptionsColumn OptionsColumn { get; } = new TreeListOptionsColumn();
         public TreeListOptionsColumnFilter OptionsFilter { get; } = new TreeListOptionsColumnFilter();
         public DevExpress.XtraTreeList.Data.UnboundColumnType UnboundType { get; set; }
-        public DevExpress.XtraTreeList.Data.UnboundColumnType UnboundDataType { get => UnboundType; set => UnboundType = value; }
+        /// <summary>The unbound column's value type; setting it makes the column unbound.</summary>
+        public Type UnboundDataType
+        {
+            get => unboundDataType ?? (UnboundType == DevExpress.XtraTreeList.Data.UnboundColumnType.Bound ? typeof(void) : DevExpress.Data.UnboundTypes.ToType((DevExpress.Data.UnboundColumnType)Enum.Parse(typeof(DevExpress.Data.UnboundColumnType), UnboundType.ToString())));
+            set
+            {
+                unboundDataType = value == typeof(void) ? null : value;
+                UnboundType = unboundDataType == null ? DevExpress.XtraTreeList.Data.UnboundColumnType.Bound
+                    : (DevExpress.XtraTreeList.Data.UnboundColumnType)Enum.Parse(typeof(DevExpress.XtraTreeList.Data.UnboundColumnType), DevExpress.Data.UnboundTypes.FromType(unboundDataType).ToString());
+            }
+        }
+        Type unboundDataType;
         public string UnboundExpression { get; set; } = "";
         public DevExpress.XtraGrid.Columns.ColumnFilterMode FilterMode { get; set; }
         public DevExpress.Data.ColumnSortOrder SortOrder { get; set; }
@@ -62,15 +73,18 @@ namespace DevExpress.XtraTreeList.Columns
         public bool AllowSize { get; set; } = true;
         public bool ShowInCustomizationForm { get; set; } = true;
         public bool FixedWidth { get; set; }
-        public bool Printable { get; set; } = true;
+        public DevExpress.Utils.DefaultBoolean Printable { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public bool AllowIncrementalSearch { get; set; } = true;
         public bool AllowMoveToCustomizationForm { get; set; } = true;
+        public bool ShowInExpressionEditor { get; set; } = true;
     }
 
     public class TreeListOptionsColumnFilter
     {
         public bool AllowFilter { get; set; } = true;
         public bool AllowAutoFilter { get; set; } = true;
+        /// <summary>How the auto filter row compares a column's text.</summary>
+        public AutoFilterCondition AutoFilterCondition { get; set; }
     }
 
     public class TreeListColumnCollection : CollectionBase, IEnumerable<TreeListColumn>

@@ -164,7 +164,7 @@ namespace DevExpress.XtraGrid.Views.Base
             if (sortCols.Count > 0)
             {
                 // Keys are read once per row; equal keys keep the source order.
-                var keys = result.ToDictionary(li => li, li => sortCols.Select(c => GetListValue(li, list[li], c)).ToArray());
+                var keys = result.ToDictionary(li => li, li => sortCols.Select(c => SortValue(li, c)).ToArray());
                 result.Sort((a, b) => CompareKeys(keys[a], keys[b], sortCols, a, b));
             }
             return result;
@@ -196,6 +196,9 @@ namespace DevExpress.XtraGrid.Views.Base
         List<GridColumn> SortColumns() => Columns.Cast<GridColumn>().Where(c => c.GroupIndex >= 0).OrderBy(c => c.GroupIndex)
             .Concat(Columns.Cast<GridColumn>().Where(c => c.GroupIndex < 0 && c.SortOrder != ColumnSortOrder.None).OrderBy(c => c.SortIndex)).ToList();
 
+        /// <summary>A grouped column with FieldNameSortGroup orders its groups by that field's value.</summary>
+        object SortValue(int li, GridColumn c) => c.GroupIndex >= 0 && !string.IsNullOrEmpty(c.FieldNameSortGroup) ? GetListValue(li, list[li], c.FieldNameSortGroup) : GetListValue(li, list[li], c);
+
         static int CompareKeys(object[] a, object[] b, List<GridColumn> sortCols, int ia, int ib)
         {
             for (int k = 0; k < sortCols.Count; k++)
@@ -212,7 +215,7 @@ namespace DevExpress.XtraGrid.Views.Base
             var filters = RowFilters();
             string find = (findFilterText ?? "").Trim();
             var sortCols = SortColumns();
-            object[] Key(int li) => sortCols.Select(c => GetListValue(li, list[li], c)).ToArray();
+            object[] Key(int li) => sortCols.Select(c => SortValue(li, c)).ToArray();
             foreach (int li in changedItems)
             {
                 int pos = rows.IndexOf(li);
@@ -470,7 +473,7 @@ namespace DevExpress.XtraGrid.Views.Base
         public void MoveBy(int delta) => FocusedRowHandle = Math.Max(0, Math.Min(RowCount - 1, FocusedRowHandle + delta));
         public void MakeRowVisible(int rowHandle) => GridControl?.MakeRowVisible(rowHandle);
         public void MakeRowVisible(int rowHandle, bool invalidate) => MakeRowVisible(rowHandle);
-        public void MakeColumnVisible(GridColumn column) { }
+        public void MakeColumnVisible(GridColumn column) => GridControl?.MakeColumnVisible(column);
 
         internal void OnGridFocus(int rowHandle, GridColumn column)
         {
@@ -617,7 +620,7 @@ namespace DevExpress.XtraGrid.Views.Base
             set => ActiveFilterCriteria = CriteriaOperator.Parse(value);
         }
         public ViewFilter ActiveFilter => new ViewFilter(this);
-        public string FindFilterText => findFilterText;
+        public string FindFilterText { get => findFilterText; set => ApplyFindFilter(value); }
         public void ApplyFindFilter(string text) { findFilterText = text ?? ""; OnDataChanged(); }
         public void ClearFindFilter() => ApplyFindFilter("");
         public void ClearColumnsFilter()
@@ -708,8 +711,8 @@ namespace DevExpress.XtraGrid.Views.Base
         public bool Editable { get; set; } = true;
         public bool ReadOnly { get; set; }
         public bool AutoPopulateColumns { get; set; } = true;
-        public bool AllowAddRows { get; set; } = true;
-        public bool AllowDeleteRows { get; set; } = true;
+        public DevExpress.Utils.DefaultBoolean AllowAddRows { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
+        public DevExpress.Utils.DefaultBoolean AllowDeleteRows { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public bool AutoExpandAllGroups { get; set; }
         public bool CopyToClipboardWithColumnHeaders { get; set; } = true;
         public DevExpress.Utils.EditorShowMode EditorShowMode { get; set; }
@@ -727,10 +730,10 @@ namespace DevExpress.XtraGrid.Views.Base
         public bool EnableAppearanceFocusedCell { get; set; } = true;
         public bool EnableAppearanceFocusedRow { get; set; } = true;
         public bool EnableAppearanceHideSelection { get; set; } = true;
-        public bool EnableAppearanceHotTrackedRow { get; set; }
+        public DevExpress.Utils.DefaultBoolean EnableAppearanceHotTrackedRow { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public DevExpress.XtraGrid.Views.Grid.GridMultiSelectMode MultiSelectMode { get; set; }
         public int CheckBoxSelectorColumnWidth { get; set; }
-        public bool ShowCheckBoxSelectorInColumnHeader { get; set; }
+        public DevExpress.Utils.DefaultBoolean ShowCheckBoxSelectorInColumnHeader { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public DevExpress.Utils.DefaultBoolean AllowContentSelection { get; set; }
     }
 

@@ -86,10 +86,22 @@ namespace DevExpress.XtraGrid.Views.Grid
         internal void RaiseCustomDrawEmptyForeground(CustomDrawEventArgs e) => CustomDrawEmptyForeground?.Invoke(this, e);
         internal bool HasEmptyForeground => CustomDrawEmptyForeground != null;
         internal void RaiseTopRowChanged(int top) { TopRowIndex = top; TopRowChanged?.Invoke(this, EventArgs.Empty); }
+        public event EventHandler LeftCoordChanged;
+        internal void RaiseLeftCoordChanged() => LeftCoordChanged?.Invoke(this, EventArgs.Empty);
+        /// <summary>The columns' horizontal scroll position in pixels; setting it scrolls.</summary>
+        public int LeftCoord
+        {
+            get => GridControl?.LeftCoord ?? 0;
+            set { if (GridControl == null || GridControl.LeftCoord == value) return; GridControl.LeftCoord = value; RaiseLeftCoordChanged(); }
+        }
+        /// <summary>Repaints one cell.</summary>
+        public void RefreshRowCell(int rowHandle, GridColumn column) => GridControl?.RefreshCell(rowHandle, column);
         public override void LayoutChanged() { base.LayoutChanged(); if (!IsLocked) Layout?.Invoke(this, EventArgs.Empty); }
         internal override void OnColumnAdded(GridColumn column) { base.OnColumnAdded(column); ColumnChanged?.Invoke(this, EventArgs.Empty); }
         internal bool HasCustomDrawCell => CustomDrawCell != null;
         internal bool HasCustomDrawRowIndicator => CustomDrawRowIndicator != null;
+        internal bool HasCustomDrawColumnHeader => CustomDrawColumnHeader != null;
+        internal void RaiseCustomDrawColumnHeader(ColumnHeaderCustomDrawEventArgs e) => CustomDrawColumnHeader?.Invoke(this, e);
         internal void RaiseCustomDrawRowIndicator(RowIndicatorCustomDrawEventArgs e) => CustomDrawRowIndicator?.Invoke(this, e);
         internal void RaiseCustomDrawCell(RowCellCustomDrawEventArgs e) => CustomDrawCell?.Invoke(this, e);
 
@@ -277,10 +289,10 @@ namespace DevExpress.XtraGrid.Views.Grid
         public bool ShowFooter { get; set; }
         public bool EnableAppearanceEvenRow { get; set; }
         public bool EnableAppearanceOddRow { get; set; }
-        public bool ColumnHeaderAutoHeight { get; set; }
+        public DevExpress.Utils.DefaultBoolean ColumnHeaderAutoHeight { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public bool ShowColumnHeaders { get; set; } = true;
-        public bool ShowVerticalLines { get; set; } = true;
-        public bool ShowHorizontalLines { get; set; } = true;
+        public DevExpress.Utils.DefaultBoolean ShowVerticalLines { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
+        public DevExpress.Utils.DefaultBoolean ShowHorizontalLines { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public bool ShowDetailButtons { get; set; } = true;
         public int BestFitMaxRowCount { get; set; } = -1;
         public NewItemRowPosition NewItemRowPosition { get; set; }
@@ -325,7 +337,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         public bool EnableFooterMenu { get; set; } = true;
         public bool EnableGroupPanelMenu { get; set; } = true;
         public bool EnableGroupRowMenu { get; set; }
-        public bool ShowAddNewSummaryItem { get; set; }
+        public DevExpress.Utils.DefaultBoolean ShowAddNewSummaryItem { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public bool ShowAutoFilterRowItem { get; set; } = true;
         public bool ShowConditionalFormattingItem { get; set; }
         public bool ShowDateTimeGroupIntervalItems { get; set; } = true;
@@ -343,10 +355,9 @@ namespace DevExpress.XtraGrid.Views.Grid
         public bool EnableDetailToolTip { get; set; }
     }
 
-    public class GridOptionsLayout
+    public class GridOptionsLayout : DevExpress.Utils.OptionsLayoutBase
     {
         public bool StoreVisualOptions { get; set; } = true;
-        public string LayoutVersion { get; set; } = "";
         public OptionsColumnLayout Columns { get; } = new OptionsColumnLayout();
     }
     public class OptionsColumnLayout

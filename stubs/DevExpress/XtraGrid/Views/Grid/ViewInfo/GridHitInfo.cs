@@ -1,4 +1,5 @@
 // Stands in for DevExpress DevExpress.XtraGrid.Views.Grid.ViewInfo: what lies under a point of the grid, and the view's layout info.
+using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Linq;
@@ -43,8 +44,11 @@ namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
             if (colBounds.IsEmpty) return null;
             return new GridCellInfo(row.RowHandle, column, new Rectangle(colBounds.Left, row.Bounds.Top, colBounds.Width, row.Bounds.Height));
         }
-        public GridViewRects ViewRects => new GridViewRects(view.GridControl?.GetRowsArea() ?? Rectangle.Empty, Bounds);
+        public GridViewRects ViewRects => new GridViewRects(view.GridControl?.GetRowsArea() ?? Rectangle.Empty, Bounds)
+        { ColumnPanel = view.GridControl?.GetColumnPanel() ?? Rectangle.Empty, ColumnPanelWidth = view.GridControl?.ColumnPanelWidth ?? 0 };
         public int ColumnRowHeight => view.GridControl?.ColumnHeaderHeight ?? 0;
+        /// <summary>The height the view needs to show all its rows (header, rows, footer), at most the given bounds' height.</summary>
+        public int CalcRealViewHeight(Rectangle bounds, bool fullHeight) => Math.Min(bounds.Height, view.GridControl?.ContentHeight ?? 0);
     }
 
     public class GridRowInfo
@@ -69,6 +73,8 @@ namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
         internal GridViewRects(Rectangle rows, Rectangle client) { Rows = rows; Client = client; }
         public Rectangle Rows { get; }
         public Rectangle Client { get; }
+        public Rectangle ColumnPanel { get; internal set; }
+        public int ColumnPanelWidth { get; internal set; }
     }
 
     public class GridColumnsInfo
