@@ -77,11 +77,10 @@ Partial Public Class FrmSickFatora
     Friend WithEvents StateVerifiedLock As DevExpress.XtraEditors.SimpleButton
 
     ''' <summary>
-    ''' These caches are created without New and are not ReadOnly, so they stay Nothing until
-    ''' assigned and can be replaced later. Keys are Long values.
+    ''' Keys are Long values.
     ''' </summary>
-    Dim HospitalEiadaStoreCache As Dictionary(Of Long, Long)
-    Dim HospitalItemStockAffectingCache As Dictionary(Of Long, Boolean)
+    Dim HospitalEiadaStoreCache As New Dictionary(Of Long, Long)
+    Dim HospitalItemStockAffectingCache As New Dictionary(Of Long, Boolean)
 
     Dim _Frm_load As Int64
 
@@ -121,10 +120,10 @@ Partial Public Class FrmSickFatora
     Dim Skip_Event, InvoiceSaveInProgress As Boolean
     Dim Skip_Checked As Boolean
     ' Hot caches for master data used inside hospital grid lookups.
-    Private ReadOnly HospitalScalarCache As Dictionary(Of String, String)
-    Private ReadOnly HospitalTableCache As Dictionary(Of String, DataTable)
-    Private ReadOnly HospitalMasterScalarCache As Dictionary(Of String, String)
-    Private ReadOnly HospitalMasterTableCache As Dictionary(Of String, DataTable)
+    Private ReadOnly HospitalScalarCache As New Dictionary(Of String, String)(StringComparer.Ordinal)
+    Private ReadOnly HospitalTableCache As New Dictionary(Of String, DataTable)(StringComparer.Ordinal)
+    Private ReadOnly HospitalMasterScalarCache As New Dictionary(Of String, String)(StringComparer.Ordinal)
+    Private ReadOnly HospitalMasterTableCache As New Dictionary(Of String, DataTable)(StringComparer.Ordinal)
     ''' <summary>
     ''' Is_Visit_Esal is a Boolean, but IsDoctor is an Object, so IsDoctor starts as Nothing rather
     ''' than False.
