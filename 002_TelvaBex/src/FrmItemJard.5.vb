@@ -244,7 +244,7 @@ Partial Public Class FrmItemJard
     End Sub
 
     Private Sub DocumentDate_Leave(sender As Object, e As EventArgs) Handles DocumentDate.Leave
-        VelratoDocumentDateGuard.WarnIfFarFuture(Me, DocumentDate)
+        SilaDocumentDateGuard.WarnIfFarFuture(Me, DocumentDate)
     End Sub
 
     Private Sub BtnNew_Click(sender As Object, e As EventArgs) Handles BtnNew.Click
