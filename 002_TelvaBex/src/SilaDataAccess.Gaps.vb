@@ -22,6 +22,56 @@ Partial Public Class SilaDataAccess
         Return Task.Run(Function() UpdateFieldRow(tableName, criteriaName, criteriaValue, captured))
     End Function
 
+    ' The awaited form of UpdateRowByQueryCached: the row is read and written on a pool thread, and
+    ' the form's values are copied into it on the caller's thread, where its controls live. A blank
+    ' cache key builds the update command afresh.
+    Public Async Function UpdateRowByQueryAsync(ByVal queryString As String, ByVal container As Control, ByVal metadataCacheKey As String) As Task(Of String)
+        If String.IsNullOrWhiteSpace(queryString) Then Throw New ArgumentException("Query is required.", "queryString")
+        If container Is Nothing Then Throw New ArgumentNullException("container")
+        Dim connectionString As String = SQLconn.ConnectionString
+        Dim cacheKey As String = If(String.IsNullOrWhiteSpace(metadataCacheKey), Nothing, connectionString & vbNullChar & metadataCacheKey.Trim().ToUpperInvariant())
+        Try
+            Dim table As DataTable = Await Task.Run(Function()
+                                                        Dim read As New DataTable()
+                                                        Using adapter As New SqlDataAdapter(queryString, connectionString)
+                                                            adapter.Fill(read)
+                                                        End Using
+                                                        Return read
+                                                    End Function)
+            Using table
+                If table.Rows.Count = 0 Then Return "عذراً... هذا السجل غير موجود"
+                ApplyLegacyControlValues(table.Rows(0), container, Nothing)
+                Using changes As DataTable = table.GetChanges(DataRowState.Modified)
+                    If changes Is Nothing Then Return ""
+                End Using
+                Await Task.Run(Sub()
+                                   Using connection As New SqlConnection(connectionString)
+                                       connection.Open()
+                                       Using adapter As New SqlDataAdapter(queryString, connection)
+                                           Dim updateCommand As System.Data.SqlClient.SqlCommand = If(cacheKey Is Nothing, Nothing, GetCachedLegacyUpdateCommand(cacheKey))
+                                           If updateCommand Is Nothing Then
+                                               Using builder As New SqlCommandBuilder(adapter)
+                                                   updateCommand = builder.GetUpdateCommand()
+                                                   If cacheKey IsNot Nothing Then CacheLegacyUpdateCommand(cacheKey, updateCommand)
+                                               End Using
+                                           End If
+                                           Using updateCommand
+                                               updateCommand.Connection = connection
+                                               adapter.UpdateCommand = updateCommand
+                                               adapter.Update(table)
+                                           End Using
+                                       End Using
+                                   End Using
+                               End Sub)
+            End Using
+            Return ""
+        Catch ex As Exception
+            ' A failure evicts the cached command, so the next call rebuilds it.
+            If cacheKey IsNot Nothing Then RemoveCachedLegacyUpdateCommand(cacheKey)
+            Return ex.Message
+        End Try
+    End Function
+
     ' One table per query, in the order given, read over one connection of its own.
     Public Function GetDataSet(ByVal connectionString As String, ByVal queries As IEnumerable(Of String)) As DataSet
         Dim result As New DataSet()
