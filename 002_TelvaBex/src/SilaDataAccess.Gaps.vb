@@ -16,6 +16,13 @@ Partial Public Class SilaDataAccess
         Return Task.Run(Function() CheckRecordExsist(query))
     End Function
 
+    ' The awaited form of GetItemRatiosRefreshForInvoice on this connection; the flag leaves out the
+    ' marble service lines, as that read does.
+    Public Function RefreshInvoiceItemRatiosAsync(ByVal invoiceID As Long, ByVal sheetID As Long, ByVal excludeMarbleServices As Boolean) As Task(Of VelratoInvoiceItemRatioRefreshResult)
+        Dim connectionString As String = SQLconn.ConnectionString
+        Return Task.Run(Function() GetItemRatiosRefreshForInvoice(connectionString, invoiceID, sheetID, excludeMarbleServices))
+    End Function
+
     ' The fields are copied before the work leaves the caller's thread.
     Public Function UpdateFieldRowAsync(ByVal tableName As String, ByVal criteriaName As String, ByVal criteriaValue As String, ByVal values As IEnumerable(Of KeyValuePair(Of String, Object))) As Task(Of String)
         Dim captured = PrivaFen.MainLibalary.EvnolorLibalary.SnapshotFieldValues(values)
