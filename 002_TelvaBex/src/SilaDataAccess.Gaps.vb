@@ -1,0 +1,125 @@
+Imports System.Data.SqlClient
+
+' Members callers read on the data access: the awaited forms of its reads and writes run the same
+' call on a pool thread, so the form stays responsive while the database answers.
+Partial Public Class SilaDataAccess
+
+    Public Function GetDataTableAsync(ByVal query As String) As Task(Of DataTable)
+        Return Task.Run(Function() GetDataTable(query))
+    End Function
+
+    Public Function SqlCommandAsync(ByVal query As String) As Task(Of String)
+        Return Task.Run(Function() SqlCommand(query))
+    End Function
+
+    Public Function CheckRecordExsistAsync(ByVal query As String) As Task(Of Boolean)
+        Return Task.Run(Function() CheckRecordExsist(query))
+    End Function
+
+    ' The awaited form of GetItemRatiosRefreshForInvoice on this connection; the flag leaves out the
+    ' marble service lines, as that read does.
+    Public Function RefreshInvoiceItemRatiosAsync(ByVal invoiceID As Long, ByVal sheetID As Long, ByVal excludeMarbleServices As Boolean) As Task(Of VelratoInvoiceItemRatioRefreshResult)
+        Dim connectionString As String = SQLconn.ConnectionString
+        Return Task.Run(Function() GetItemRatiosRefreshForInvoice(connectionString, invoiceID, sheetID, excludeMarbleServices))
+    End Function
+
+    ' The fields are copied before the work leaves the caller's thread.
+    Public Function UpdateFieldRowAsync(ByVal tableName As String, ByVal criteriaName As String, ByVal criteriaValue As String, ByVal values As IEnumerable(Of KeyValuePair(Of String, Object))) As Task(Of String)
+        Dim captured = PrivaFen.MainLibalary.EvnolorLibalary.SnapshotFieldValues(values)
+        Return Task.Run(Function() UpdateFieldRow(tableName, criteriaName, criteriaValue, captured))
+    End Function
+
+    ' The awaited form of UpdateRowByQueryCached: the row is read and written on a pool thread, and
+    ' the form's values are copied into it on the caller's thread, where its controls live. A blank
+    ' cache key builds the update command afresh.
+    Public Async Function UpdateRowByQueryAsync(ByVal queryString As String, ByVal container As Control, ByVal metadataCacheKey As String) As Task(Of String)
+        If String.IsNullOrWhiteSpace(queryString) Then Throw New ArgumentException("Query is required.", "queryString")
+        If container Is Nothing Then Throw New ArgumentNullException("container")
+        Dim connectionString As String = SQLconn.ConnectionString
+        Dim cacheKey As String = If(String.IsNullOrWhiteSpace(metadataCacheKey), Nothing, connectionString & vbNullChar & metadataCacheKey.Trim().ToUpperInvariant())
+        Try
+            Dim table As DataTable = Await Task.Run(Function()
+                                                        Dim read As New DataTable()
+                                                        Using adapter As New SqlDataAdapter(queryString, connectionString)
+                                                            adapter.Fill(read)
+                                                        End Using
+                                                        Return read
+                                                    End Function)
+            Using table
+                If table.Rows.Count = 0 Then Return "عذراً... هذا السجل غير موجود"
+                ApplyLegacyControlValues(table.Rows(0), container, Nothing)
+                Using changes As DataTable = table.GetChanges(DataRowState.Modified)
+                    If changes Is Nothing Then Return ""
+                End Using
+                Await Task.Run(Sub()
+                                   Using connection As New SqlConnection(connectionString)
+                                       connection.Open()
+                                       Using adapter As New SqlDataAdapter(queryString, connection)
+                                           Dim updateCommand As System.Data.SqlClient.SqlCommand = If(cacheKey Is Nothing, Nothing, GetCachedLegacyUpdateCommand(cacheKey))
+                                           If updateCommand Is Nothing Then
+                                               Using builder As New SqlCommandBuilder(adapter)
+                                                   updateCommand = builder.GetUpdateCommand()
+                                                   If cacheKey IsNot Nothing Then CacheLegacyUpdateCommand(cacheKey, updateCommand)
+                                               End Using
+                                           End If
+                                           Using updateCommand
+                                               updateCommand.Connection = connection
+                                               adapter.UpdateCommand = updateCommand
+                                               adapter.Update(table)
+                                           End Using
+                                       End Using
+                                   End Using
+                               End Sub)
+            End Using
+            Return ""
+        Catch ex As Exception
+            ' A failure evicts the cached command, so the next call rebuilds it.
+            If cacheKey IsNot Nothing Then RemoveCachedLegacyUpdateCommand(cacheKey)
+            Return ex.Message
+        End Try
+    End Function
+
+    ' One table per query, in the order given, read over one connection of its own.
+    Public Function GetDataSet(ByVal connectionString As String, ByVal queries As IEnumerable(Of String)) As DataSet
+        Dim result As New DataSet()
+        Using connection As New SqlConnection(connectionString)
+            connection.Open()
+            For Each query As String In queries
+                Using adapter As New SqlDataAdapter(query, connection)
+                    adapter.SelectCommand.CommandTimeout = 0
+                    Dim table As New DataTable()
+                    adapter.Fill(table)
+                    result.Tables.Add(table)
+                End Using
+            Next
+        End Using
+        Return result
+    End Function
+
+    ' Inserts a row holding only its SaveUser and reads back the identity that insert made, in one
+    ' statement, so no other user's row can be taken for it. A failure comes back as the message.
+    Public Function AddIdentityRowAsync(ByVal tableName As String, ByVal identityColumn As String, ByVal saveUser As Long) As Task(Of VelratoIdentityInsertResult)
+        If SilaCompanyLinkState.Blocks(SQLconn) Then
+            Return Task.FromResult(New VelratoIdentityInsertResult() With {.Identity = 0L, .ErrorMessage = "انقطع الاتصال بالشركة. اضغط على سطر الحالة للعمل على الفرع.", .UsedAtomicIdentity = False})
+        End If
+        Dim connectionString As String = SQLconn.ConnectionString
+        Return Task.Run(Function()
+                            Try
+                                Using connection As New SqlConnection(connectionString),
+                                      command As New System.Data.SqlClient.SqlCommand("INSERT INTO " & tableName & " (SaveUser) VALUES (@SaveUser); SELECT CAST(SCOPE_IDENTITY() AS bigint) AS [" & identityColumn & "]", connection)
+                                    command.Parameters.AddWithValue("@SaveUser", saveUser)
+                                    connection.Open()
+                                    Dim identity As Object = command.ExecuteScalar()
+                                    Return New VelratoIdentityInsertResult() With {.Identity = If(identity Is Nothing OrElse IsDBNull(identity), 0L, CLng(identity)), .ErrorMessage = "", .UsedAtomicIdentity = True}
+                                End Using
+                            Catch ex As Exception
+                                Return New VelratoIdentityInsertResult() With {.Identity = 0L, .ErrorMessage = ex.Message, .UsedAtomicIdentity = False}
+                            End Try
+                        End Function)
+    End Function
+
+    Public Sub Msg(ByVal message As String, ByVal title As String)
+        DevExpress.XtraEditors.XtraMessageBox.Show(message, title)
+    End Sub
+
+End Class
