@@ -38,9 +38,9 @@ Public Class FrmWorkspaceAccounting
     ''' The My Work indicators always cover the current week on page 1, whatever the dashboard's own
     ''' selection is.
     ''' </summary>
-    Private Function CreateMyWorkKpiContext() As VelratoWorkspaceDashboardContext
+    Private Function CreateMyWorkKpiContext() As SilaWorkspaceDashboardContext
         Dim range = VelratoWorkspaceDateRangeHelper.CurrentWeek(Nothing)
-        Dim context As New VelratoWorkspaceDashboardContext() With {
+        Dim context As New SilaWorkspaceDashboardContext() With {
             .Mode = VelratoWorkspaceDashboardMode.Journals,
             .DocumentType = 11,
             .FromDate = range.FromDate,
@@ -186,7 +186,7 @@ Public Class FrmWorkspaceAccounting
     ''' </summary>
     Private NotInheritable Class AutoAnalyticsPayload
         Public Property Snapshot As VelratoWorkspaceDashboardSnapshot
-        Public Property Context As VelratoWorkspaceDashboardContext
+        Public Property Context As SilaWorkspaceDashboardContext
     End Class
     ''' <summary>
     ''' The shell is attached after InitializeComponent because the tab controls exist only from
@@ -595,7 +595,7 @@ Public Class FrmWorkspaceAccounting
         Return Interlocked.Read(_refreshVersion) = refreshVersion AndAlso Not IsDisposed AndAlso Not Disposing AndAlso SilaWorkspaceActiveLoadScheduler.IsActiveModule(SchedulerModuleKey)
     End Function
 
-    Private Function MatchesCurrentDateSelection(context As VelratoWorkspaceDashboardContext) As Boolean
+    Private Function MatchesCurrentDateSelection(context As SilaWorkspaceDashboardContext) As Boolean
         If context Is Nothing OrElse dashboard Is Nothing Then Return False
         Dim selection = dashboard.CurrentDateRangeSelection
         ' With no date selection on the dashboard, any context counts as current.
@@ -703,7 +703,7 @@ Public Class FrmWorkspaceAccounting
         RefreshMyWorkIfStale()
     End Sub
 
-    Private Function CreateAuthorizedDashboardContext(pageIndex As Integer) As VelratoWorkspaceDashboardContext
+    Private Function CreateAuthorizedDashboardContext(pageIndex As Integer) As SilaWorkspaceDashboardContext
         ' Callers must ensure the dashboard exists, because the context is taken from its current
         ' date and page selection.
         If dashboard Is Nothing Then Throw New InvalidOperationException("لم تجهز لوحة المؤشرات بعد.")
@@ -943,7 +943,7 @@ Public Class FrmWorkspaceAccounting
 
     Private Async Function RefreshDashboardAsync() As Task
         Dim refreshVersion As Long
-        Dim context As VelratoWorkspaceDashboardContext
+        Dim context As SilaWorkspaceDashboardContext
         If Not _canViewDashboard OrElse IsDisposed OrElse Disposing OrElse _allowedSheetIDs.Count = 0 OrElse Not IndicatorsViewReady() Then Return
         ' Every full refresh takes a new version. LifecycleCancelPendingLoads also bumps the same
         ' counter, so a refresh already in flight sees the mismatch at IsRefreshCurrent and skips
@@ -957,14 +957,14 @@ Public Class FrmWorkspaceAccounting
         Await RefreshMovementAsync(context)
     End Function
 
-    Private Async Function RefreshAnalyticsAsync(context As VelratoWorkspaceDashboardContext) As Task
+    Private Async Function RefreshAnalyticsAsync(context As SilaWorkspaceDashboardContext) As Task
         Dim snapshot As VelratoWorkspaceDashboardSnapshot
         ' CancellationToken.None still yields a token linked to the form's lifetime.
         snapshot = Await PrepareAnalyticsAsync(context, CancellationToken.None)
         If snapshot IsNot Nothing AndAlso Not IsDisposed AndAlso Not Disposing AndAlso dashboard IsNot Nothing AndAlso MatchesCurrentDateSelection(context) Then dashboard.BindAnalytics(snapshot, _journalDocumentCaption)
     End Function
 
-    Private Async Function PrepareAnalyticsAsync(context As VelratoWorkspaceDashboardContext, externalToken As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot)
+    Private Async Function PrepareAnalyticsAsync(context As SilaWorkspaceDashboardContext, externalToken As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot)
         If Not _canViewDashboard OrElse dashboard Is Nothing Then Return Nothing
         ' Only one analytics load is kept alive. The previous token source is cancelled and
         ' disposed before the new one replaces it.
@@ -995,7 +995,7 @@ Public Class FrmWorkspaceAccounting
         End Try
     End Function
 
-    Private Async Function RefreshMovementAsync(context As VelratoWorkspaceDashboardContext) As Task
+    Private Async Function RefreshMovementAsync(context As SilaWorkspaceDashboardContext) As Task
         Dim page As VelratoWorkspaceMovementPage
         page = Await PrepareMovementAsync(context, CancellationToken.None)
         If page Is Nothing OrElse IsDisposed OrElse Disposing OrElse dashboard Is Nothing OrElse Not MatchesCurrentDateSelection(context) Then Return
@@ -1009,7 +1009,7 @@ Public Class FrmWorkspaceAccounting
         dashboard.BindMovement(page, _journalDocumentCaption)
     End Function
 
-    Private Async Function PrepareMovementAsync(context As VelratoWorkspaceDashboardContext, externalToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
+    Private Async Function PrepareMovementAsync(context As SilaWorkspaceDashboardContext, externalToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
         If Not _canViewDashboard OrElse dashboard Is Nothing Then Return Nothing
         ' This follows the same cancel, replace and version rule as PrepareAnalyticsAsync, with
         ' its own token source and counter, so analytics and movement loads do not cancel each

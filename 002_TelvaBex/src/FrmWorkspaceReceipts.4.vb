@@ -52,7 +52,7 @@ Partial Public Class FrmWorkspaceReceipts
         Await Me.RefreshMovementAsync(context)
     End Function
 
-    Private Async Function RefreshAnalyticsAsync(context As VelratoWorkspaceDashboardContext) As Task
+    Private Async Function RefreshAnalyticsAsync(context As SilaWorkspaceDashboardContext) As Task
         ' No caller token here, so this load ends only by being superseded or completing.
         Dim snapshot = Await Me.PrepareAnalyticsAsync(context, CancellationToken.None)
         If snapshot Is Nothing OrElse Me.IsDisposed OrElse Me.Disposing OrElse Me.dashboard Is Nothing Then
@@ -66,7 +66,7 @@ Partial Public Class FrmWorkspaceReceipts
         Me.dashboard.BindAnalytics(snapshot, Me.GetDocumentCaption(context.DocumentType))
     End Function
 
-    Private Async Function PrepareAnalyticsAsync(context As VelratoWorkspaceDashboardContext, externalToken As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot)
+    Private Async Function PrepareAnalyticsAsync(context As SilaWorkspaceDashboardContext, externalToken As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot)
         If Not Me._canViewDashboard OrElse Me.dashboard Is Nothing Then
             Return Nothing
         End If
@@ -115,7 +115,7 @@ Partial Public Class FrmWorkspaceReceipts
         End Try
     End Function
 
-    Private Async Function RefreshMovementAsync(context As VelratoWorkspaceDashboardContext) As Task
+    Private Async Function RefreshMovementAsync(context As SilaWorkspaceDashboardContext) As Task
         Dim page = Await Me.PrepareMovementAsync(context, CancellationToken.None)
         If page Is Nothing OrElse Me.IsDisposed OrElse Me.Disposing OrElse Me.dashboard Is Nothing OrElse Not Me.MatchesCurrentDateSelection(context) Then
             Return

@@ -13,7 +13,7 @@ Partial Public Class FrmWorkspaceReceipts
     Implements ISilaWorkspaceModuleLifecycle
     Implements ISilaWorkspacePersistentViewModule
 
-    Private Async Function PrepareMovementAsync(context As VelratoWorkspaceDashboardContext, externalToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
+    Private Async Function PrepareMovementAsync(context As SilaWorkspaceDashboardContext, externalToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
         Dim dashboardData = Me.dashboard
         If Not Me._canViewDashboard OrElse dashboardData Is Nothing Then Return Nothing
 

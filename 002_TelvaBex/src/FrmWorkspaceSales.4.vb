@@ -25,7 +25,7 @@ Partial Public Class FrmWorkspaceSales
 
     Private NotInheritable Class AutoAnalyticsPayload
         Public Property Snapshot() As VelratoWorkspaceDashboardSnapshot
-        Public Property Context() As VelratoWorkspaceDashboardContext
+        Public Property Context() As SilaWorkspaceDashboardContext
     End Class
 
 #Region "Orders workflow"
@@ -231,9 +231,9 @@ Partial Public Class FrmWorkspaceSales
         BeginMyWorkLoad()
     End Sub
 
-    Private Function CreateMyWorkKpiContext(documentType As Integer) As VelratoWorkspaceDashboardContext
+    Private Function CreateMyWorkKpiContext(documentType As Integer) As SilaWorkspaceDashboardContext
         Dim week = VelratoWorkspaceDateRangeHelper.CurrentWeek(Nothing)
-        Dim context As New VelratoWorkspaceDashboardContext With {
+        Dim context As New SilaWorkspaceDashboardContext With {
             .Mode = InvoiceProfile.DashboardMode,
             .DocumentType = documentType,
             .FromDate = week.FromDate,

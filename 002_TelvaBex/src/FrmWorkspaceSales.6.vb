@@ -8,7 +8,7 @@ Partial Public Class FrmWorkspaceSales
     ''' Returns Nothing when the dashboard is unavailable, the view is not ready, or the load was
     ''' cancelled, superseded or failed.
     ''' </summary>
-    Private Async Function PrepareAnalyticsAsync(context As VelratoWorkspaceDashboardContext, externalToken As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot)
+    Private Async Function PrepareAnalyticsAsync(context As SilaWorkspaceDashboardContext, externalToken As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot)
         If Not _canViewDashboard OrElse dashboard Is Nothing Then
             Return Nothing
         End If
@@ -49,7 +49,7 @@ Partial Public Class FrmWorkspaceSales
         End Try
     End Function
 
-    Private Async Function RefreshMovementAsync(context As VelratoWorkspaceDashboardContext) As Task
+    Private Async Function RefreshMovementAsync(context As SilaWorkspaceDashboardContext) As Task
         ' No outside token; older movement loads are cancelled through _movementCancellation
         ' instead.
         Dim page = Await PrepareMovementAsync(context, CancellationToken.None)
@@ -66,7 +66,7 @@ Partial Public Class FrmWorkspaceSales
         End If
     End Function
 
-    Private Async Function PrepareMovementAsync(context As VelratoWorkspaceDashboardContext, externalToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
+    Private Async Function PrepareMovementAsync(context As SilaWorkspaceDashboardContext, externalToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
         If Not _canViewDashboard OrElse dashboard Is Nothing Then
             Return Nothing
         End If

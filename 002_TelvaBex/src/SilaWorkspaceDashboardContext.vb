@@ -24,6 +24,14 @@ Public NotInheritable Class SilaWorkspaceDashboardContext
 
     Public Property DrilldownKey As String = String.Empty
     Public Property DrilldownValue As String = String.Empty
+    Public Property AuthorizationFingerprint As String = String.Empty
+    Public Property NavigationVersion As Long
+    Public Property AnchorDate As Date
+    Public Property PeriodMode As VelratoWorkspacePeriodMode = VelratoWorkspacePeriodMode.Month
+    Public Property CanDrillDown As Boolean = True
+    Public Property AggressiveDetailReloadEnabled As Boolean
+    Public Property RequestVersion As Long
+    Public Property RequestToken As Long
 
     ''' <summary>
     ''' Returns a new context with every property copied and only the page changed. Page index and
@@ -51,7 +59,15 @@ Public NotInheritable Class SilaWorkspaceDashboardContext
             .CurrencyID = Me.CurrencyID,
             .ReceiptAccountPerspective = Me.ReceiptAccountPerspective,
             .DrilldownKey = Me.DrilldownKey,
-            .DrilldownValue = Me.DrilldownValue
+            .DrilldownValue = Me.DrilldownValue,
+            .AuthorizationFingerprint = Me.AuthorizationFingerprint,
+            .NavigationVersion = Me.NavigationVersion,
+            .AnchorDate = Me.AnchorDate,
+            .PeriodMode = Me.PeriodMode,
+            .CanDrillDown = Me.CanDrillDown,
+            .AggressiveDetailReloadEnabled = Me.AggressiveDetailReloadEnabled,
+            .RequestVersion = Me.RequestVersion,
+            .RequestToken = Me.RequestToken
         }
     End Function
 End Class

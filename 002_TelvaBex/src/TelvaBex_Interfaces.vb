@@ -73,6 +73,16 @@ Public Enum SilaWorkspaceDashboardViewKind
 	DueDate = 1
 	Agreement = 2
 	Branch = 3
+	CommandsOnly
+	SystemStatus
+	Rooms
+	Projects
+	Hospital
+	ForeignCurrency
+	FixedAssets
+	Payroll
+	Branches
+	AccountCards
 End Enum
 
 ''' <summary>

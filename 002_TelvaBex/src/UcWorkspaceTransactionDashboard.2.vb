@@ -42,7 +42,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
     Private _totalPages As Integer = 1
     Private _drilldownKey As String = String.Empty
     Private _drilldownValue As String = String.Empty
-    Private _movementColumnDefinitions As New List(Of VelratoWorkspaceGridColumnDefinition)()
+    Private _movementColumnDefinitions As New List(Of SilaWorkspaceGridColumnDefinition)()
     Private _metricSlotKeys As String = String.Empty
     Private _accessState As SilaWorkspaceDashboardAccessState = SilaWorkspaceDashboardAccessState.Allowed
     Private _accessMessage As String = String.Empty

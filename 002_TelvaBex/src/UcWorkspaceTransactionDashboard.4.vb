@@ -404,8 +404,8 @@ Partial Public Class UcWorkspaceTransactionDashboard
         ' In receipts mode this button selects the party dimension; elsewhere it selects the
         ' method dimension.
         Dim paymentDimension = If(_mode = VelratoWorkspaceDashboardMode.Receipts,
-                                  VelratoWorkspaceInvoiceAnalysisDimension.Party,
-                                  VelratoWorkspaceInvoiceAnalysisDimension.Method)
+                                  VelratoWorkspaceInvoiceAnalysisDimension.PrimaryAccount,
+                                  VelratoWorkspaceInvoiceAnalysisDimension.PaymentMethod)
         SelectInvoiceAnalysisDimension(paymentDimension, True)
     End Sub
 

@@ -18,17 +18,17 @@ Public NotInheritable Class VelratoJournalsWorkspaceDataService
         Return VelratoSalesWorkspaceDataService.LoadAllowedSheetsAsync(New Integer() {FinancialJournalDocumentType}, cancellationToken)
     End Function
 
-    Private Shared Function IsSupported(ByVal context As VelratoWorkspaceDashboardContext) As Boolean
+    Private Shared Function IsSupported(ByVal context As SilaWorkspaceDashboardContext) As Boolean
         ' This is true only for a non-null context whose document type is the financial-journal
         ' type.
         Return Not context Is Nothing AndAlso context.DocumentType = FinancialJournalDocumentType
     End Function
 
-    Private Shared Function BuildHeaderFilter(ByVal context As VelratoWorkspaceDashboardContext, ByVal headerAlias As String, ByVal sheetAlias As String) As String
+    Private Shared Function BuildHeaderFilter(ByVal context As SilaWorkspaceDashboardContext, ByVal headerAlias As String, ByVal sheetAlias As String) As String
         Return BuildScopedHeaderFilter(headerAlias, sheetAlias, " AND " & headerAlias & ".DocumentDate>=@WorkspaceFromDate AND " & headerAlias & ".DocumentDate<@WorkspaceToDateExclusive")
     End Function
 
-    Private Shared Function BuildJournalMetricsQuery(ByVal context As VelratoWorkspaceDashboardContext, ByVal headerFilter As String, ByVal lineFilter As String) As String
+    Private Shared Function BuildJournalMetricsQuery(ByVal context As SilaWorkspaceDashboardContext, ByVal headerFilter As String, ByVal lineFilter As String) As String
         Dim debitExpression As String = "SUM(ISNULL(q.ma,0))"
         Dim creditExpression As String = "SUM(ISNULL(q.da,0))"
         ' Without amount permission the column is NULL, so no figure leaves the server.
@@ -53,7 +53,7 @@ Public NotInheritable Class VelratoJournalsWorkspaceDataService
             "FROM JournalSummary"
     End Function
 
-    Private Shared Sub AddJournalMetrics(ByVal snapshot As VelratoWorkspaceDashboardSnapshot, ByVal context As VelratoWorkspaceDashboardContext, ByVal row As DataRow)
+    Private Shared Sub AddJournalMetrics(ByVal snapshot As VelratoWorkspaceDashboardSnapshot, ByVal context As SilaWorkspaceDashboardContext, ByVal row As DataRow)
         ' Drill-down key and value strings must match those handled in BuildDrilldownFilter.
         ' Unmatched pairs apply no filter.
         AddMetric(snapshot, "PostedDebit", "المدين المرحل", ReadDecimal(row, "PostedDebit"), VelratoWorkspaceMetricKind.Amount, context.CanViewAmounts, "Status", "Posted", "SUM(TblQaid.ma) for posted journals", "JournalLine")
@@ -65,21 +65,21 @@ Public NotInheritable Class VelratoJournalsWorkspaceDataService
         AddMetric(snapshot, "MissingNoteCount", "قيود بلا بيان", ReadDecimal(row, "MissingNoteCount"), VelratoWorkspaceMetricKind.Count, True, "Quality", "MissingNote", "COUNT(journals) WHERE QaidNote is empty", "Journal")
     End Sub
 
-    Friend Shared Function BuildWorkspaceMetricsQuery(ByVal context As VelratoWorkspaceDashboardContext) As String
+    Friend Shared Function BuildWorkspaceMetricsQuery(ByVal context As SilaWorkspaceDashboardContext) As String
         ' An unsupported context yields an empty query. ReadWorkspaceMetrics returns an empty list
         ' in the same case.
         If Not IsSupported(context) Then Return String.Empty
         Return BuildJournalMetricsQuery(context, BuildHeaderFilter(context, "n", "s"), BuildLineFilter("q"))
     End Function
 
-    Friend Shared Function ReadWorkspaceMetrics(ByVal context As VelratoWorkspaceDashboardContext, ByVal row As DataRow) As List(Of VelratoWorkspaceMetric)
+    Friend Shared Function ReadWorkspaceMetrics(ByVal context As SilaWorkspaceDashboardContext, ByVal row As DataRow) As List(Of VelratoWorkspaceMetric)
         Dim snapshot As New VelratoWorkspaceDashboardSnapshot()
         If Not IsSupported(context) Then Return snapshot.Metrics
         AddJournalMetrics(snapshot, context, row)
         Return snapshot.Metrics
     End Function
 
-    Friend Shared Function WorkspaceMetricParameters(ByVal context As VelratoWorkspaceDashboardContext) As IEnumerable(Of SqlParameter)
+    Friend Shared Function WorkspaceMetricParameters(ByVal context As SilaWorkspaceDashboardContext) As IEnumerable(Of SqlParameter)
         Return QueryParameters(context)
     End Function
 
@@ -145,7 +145,7 @@ Public NotInheritable Class VelratoJournalsWorkspaceDataService
             " AND (ISNULL(ts.TreeName,N'') LIKE N'%' + @WorkspaceSearch + N'%' OR ISNULL(CONVERT(nvarchar(50),ts.TreeNum),N'') LIKE N'%' + @WorkspaceSearch + N'%')))"
     End Function
 
-    Private Shared Function BuildDrilldownFilter(ByVal context As VelratoWorkspaceDashboardContext, ByVal headerAlias As String) As String
+    Private Shared Function BuildDrilldownFilter(ByVal context As SilaWorkspaceDashboardContext, ByVal headerAlias As String) As String
         If context Is Nothing OrElse String.IsNullOrWhiteSpace(context.DrilldownKey) Then Return String.Empty
 
         ' Status values other than Posted or Waiting fall through to no filter.
@@ -178,7 +178,7 @@ Public NotInheritable Class VelratoJournalsWorkspaceDataService
         Return String.Empty
     End Function
 
-    Private Shared Function QueryParameters(ByVal context As VelratoWorkspaceDashboardContext) As IEnumerable(Of SqlParameter)
+    Private Shared Function QueryParameters(ByVal context As SilaWorkspaceDashboardContext) As IEnumerable(Of SqlParameter)
         Dim FromDate As Date = context.FromDate.Date
         ' The upper bound is the day after ToDate at midnight, so any time of day on ToDate is
         ' included. For example, ToDate 31 Jan 15:00 gives 1 Feb 00:00.
@@ -204,7 +204,7 @@ Public NotInheritable Class VelratoJournalsWorkspaceDataService
         Return result
     End Function
 
-    Private Shared Function BuildMovementColumns(ByVal context As VelratoWorkspaceDashboardContext, Optional ByVal showProject As Boolean = False) As List(Of VelratoWorkspaceGridColumnDefinition)
+    Private Shared Function BuildMovementColumns(ByVal context As SilaWorkspaceDashboardContext, Optional ByVal showProject As Boolean = False) As List(Of VelratoWorkspaceGridColumnDefinition)
         ' A null context or no amount permission marks the amount columns Restricted.
         Dim amountAvailability As VelratoWorkspaceMetricAvailability = If(context IsNot Nothing AndAlso context.CanViewAmounts, VelratoWorkspaceMetricAvailability.Available, VelratoWorkspaceMetricAvailability.Restricted)
         Dim result As New List(Of VelratoWorkspaceGridColumnDefinition) From {
@@ -270,7 +270,7 @@ Public NotInheritable Class VelratoJournalsWorkspaceDataService
         Return dataSet.Tables(index)
     End Function
 
-    Public Shared Async Function LoadAnalyticsAsync(ByVal context As VelratoWorkspaceDashboardContext, ByVal cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot)
+    Public Shared Async Function LoadAnalyticsAsync(ByVal context As SilaWorkspaceDashboardContext, ByVal cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot)
         Dim snapshot As New VelratoWorkspaceDashboardSnapshot()
         If Not IsSupported(context) Then Return snapshot
 
@@ -342,7 +342,7 @@ Public NotInheritable Class VelratoJournalsWorkspaceDataService
         Return snapshot
     End Function
 
-    Public Shared Async Function LoadMovementPageAsync(ByVal context As VelratoWorkspaceDashboardContext, ByVal cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
+    Public Shared Async Function LoadMovementPageAsync(ByVal context As SilaWorkspaceDashboardContext, ByVal cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
         ' Page index and page size are clamped to at least 1. A null context defaults to page 1
         ' with 100 rows.
         Dim page As New VelratoWorkspaceMovementPage With {

@@ -26,7 +26,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
         Return VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts()
     End Function
 
-    Private Shared Function BuildAccountAnalysisSql(context As VelratoWorkspaceDashboardContext, commonFilter As String, primaryPerspective As Boolean) As String
+    Private Shared Function BuildAccountAnalysisSql(context As SilaWorkspaceDashboardContext, commonFilter As String, primaryPerspective As Boolean) As String
         Dim accountColumn As String = GetAccountColumnName(context, primaryPerspective)
         Dim accountIdExpression As String = "e." & accountColumn
         ' Only TreeID_da reads names from tda. Any other column name falls to tma.
@@ -56,7 +56,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
                " ORDER BY " & If(context.CanViewAmounts, "TotalValue", "DocumentCount") & " DESC,AccountName"
     End Function
 
-    Private Shared Function BuildTrendSql(context As VelratoWorkspaceDashboardContext, commonFilter As String, approvedPredicate As String, trendValue As String) As String
+    Private Shared Function BuildTrendSql(context As SilaWorkspaceDashboardContext, commonFilter As String, approvedPredicate As String, trendValue As String) As String
         Dim bookScopedTrend As Boolean = context.InvoiceAnalysisDimension = VelratoWorkspaceInvoiceAnalysisDimension.Book
         ' The Book dimension takes its own query and returns before the shared joins and dimension
         ' switch.
@@ -111,7 +111,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
                " ORDER BY " & argumentExpression
     End Function
 
-    Private Shared Function BuildReceiptBookTrendQuery(context As VelratoWorkspaceDashboardContext, commonFilter As String, approvedPredicate As String, trendValue As String) As String
+    Private Shared Function BuildReceiptBookTrendQuery(context As SilaWorkspaceDashboardContext, commonFilter As String, approvedPredicate As String, trendValue As String) As String
         ' Groups only by SheetID and takes MAX(SheetName), so each book yields one row even though
         ' the name is not grouped. Unlike the other trend queries, this one has no TblTree joins.
         Return "SELECT ISNULL(NULLIF(MAX(s.SheetName),N''),N'بدون دفتر') AS TrendArgument, " &
@@ -123,7 +123,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
                " GROUP BY s.SheetID ORDER BY s.SheetID"
     End Function
 
-    Private Shared Function BuildAccountTrendSql(context As VelratoWorkspaceDashboardContext, commonFilter As String, approvedPredicate As String, trendValue As String, primaryPerspective As Boolean) As String
+    Private Shared Function BuildAccountTrendSql(context As SilaWorkspaceDashboardContext, commonFilter As String, approvedPredicate As String, trendValue As String, primaryPerspective As Boolean) As String
         Dim accountColumn As String = GetAccountColumnName(context, primaryPerspective)
         Dim accountIdExpression As String = "e." & accountColumn
         Dim accountNameExpression As String = If(String.Equals(accountColumn, "TreeID_da", StringComparison.OrdinalIgnoreCase), "tda.TreeName", "tma.TreeName")
@@ -169,7 +169,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
     End Function
 
     Private Shared Function GetTrendTitle(
-            context As VelratoWorkspaceDashboardContext) As String
+            context As SilaWorkspaceDashboardContext) As String
         Select Case context.InvoiceAnalysisDimension
             Case VelratoWorkspaceInvoiceAnalysisDimension.Hourly
                 Return "اتجاه الحركة حسب الساعة"
@@ -189,13 +189,13 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
         End Select
     End Function
 
-    Private Shared Function IsSupportedType(context As VelratoWorkspaceDashboardContext) As Boolean
+    Private Shared Function IsSupportedType(context As SilaWorkspaceDashboardContext) As Boolean
         ' Rejects a null context, non-positive types and types 11 and 1011. Every public entry
         ' point returns an empty result for these.
         Return context IsNot Nothing AndAlso context.DocumentType > 0 AndAlso context.DocumentType <> 11 AndAlso context.DocumentType <> 1011
     End Function
 
-    Private Shared Function BuildCommonFilter(context As VelratoWorkspaceDashboardContext, receiptAlias As String, sheetAlias As String) As String
+    Private Shared Function BuildCommonFilter(context As SilaWorkspaceDashboardContext, receiptAlias As String, sheetAlias As String) As String
         Dim dateFilter As String = BuildDateFilter(receiptAlias & ".DocumentDate", "@WorkspaceFromDate", "@WorkspaceToDateExclusive")
         ' Compares the sheet's base DocumentType. TblEsal.DocumentType holds the sheet id, as the
         ' join on s.SheetID shows.
@@ -203,7 +203,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
         Return BuildScopedDocumentFilter(receiptAlias, sheetAlias, dateFilter, typeFilter)
     End Function
 
-    Private Shared Function BuildReceiptMetricsQuery(context As VelratoWorkspaceDashboardContext, commonFilter As String) As String
+    Private Shared Function BuildReceiptMetricsQuery(context As SilaWorkspaceDashboardContext, commonFilter As String) As String
         Dim approvedPredicate As String = ReceiptApprovedPredicate
         Dim waitingPredicate As String = ReceiptWaitingPredicate
         ' When amounts are hidden the columns are NULL. ReadDecimal turns them into 0, and
@@ -226,7 +226,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
                "FROM TblEsal e JOIN TblSheet s ON s.SheetID=e.DocumentType WHERE" & commonFilter
     End Function
 
-    Private Shared Sub AddReceiptMetrics(snapshot As VelratoWorkspaceDashboardSnapshot, context As VelratoWorkspaceDashboardContext, row As DataRow)
+    Private Shared Sub AddReceiptMetrics(snapshot As VelratoWorkspaceDashboardSnapshot, context As SilaWorkspaceDashboardContext, row As DataRow)
         ' The "Status"/"Approved" and "Status"/"Waiting" pairs are the values BuildDrilldownFilter
         ' recognises.
         AddMetric(snapshot, "ApprovedValue", ReceiptMetricCaption(context, "ApprovedValue"), ReadDecimal(row, "ApprovedValue"), VelratoWorkspaceMetricKind.Amount, context.CanViewAmounts, "Status", "Approved", "SUM(TblEsal.EsalAlQema) WHERE DocumentWait<>1", "Receipt")
@@ -240,12 +240,12 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
     ''' <summary>
     ''' Returns an empty string for unsupported contexts, so callers must check before executing.
     ''' </summary>
-    Friend Shared Function BuildWorkspaceMetricsQuery(context As VelratoWorkspaceDashboardContext) As String
+    Friend Shared Function BuildWorkspaceMetricsQuery(context As SilaWorkspaceDashboardContext) As String
         If Not IsSupportedType(context) Then Return String.Empty
         Return BuildReceiptMetricsQuery(context, BuildCommonFilter(context, "e", "s"))
     End Function
 
-    Friend Shared Function ReadWorkspaceMetrics(context As VelratoWorkspaceDashboardContext, row As DataRow) As List(Of VelratoWorkspaceMetric)
+    Friend Shared Function ReadWorkspaceMetrics(context As SilaWorkspaceDashboardContext, row As DataRow) As List(Of VelratoWorkspaceMetric)
         Dim snapshot As VelratoWorkspaceDashboardSnapshot = New VelratoWorkspaceDashboardSnapshot()
         ' Unsupported contexts return an empty metric list.
         If Not IsSupportedType(context) Then Return snapshot.Metrics
@@ -253,7 +253,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
         Return snapshot.Metrics
     End Function
 
-    Friend Shared Function WorkspaceMetricParameters(context As VelratoWorkspaceDashboardContext) As IEnumerable(Of SqlParameter)
+    Friend Shared Function WorkspaceMetricParameters(context As SilaWorkspaceDashboardContext) As IEnumerable(Of SqlParameter)
         Return QueryParameters(context)
     End Function
 
@@ -278,7 +278,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
                "OR ISNULL(e.EsalNote,N'') LIKE N'%' + @WorkspaceSearch + N'%')"
     End Function
 
-    Private Shared Function BuildDrilldownFilter(context As VelratoWorkspaceDashboardContext, receiptAlias As String) As String
+    Private Shared Function BuildDrilldownFilter(context As SilaWorkspaceDashboardContext, receiptAlias As String) As String
         If context Is Nothing OrElse String.IsNullOrWhiteSpace(context.DrilldownKey) Then Return String.Empty
 
         ' A Status key with any other value falls through the checks below and adds no filter.
@@ -338,7 +338,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
                "WHEN 5 THEN N'السبت' ELSE N'الأحد' END"
     End Function
 
-    Private Shared Function BuildMovementColumns(context As VelratoWorkspaceDashboardContext, Optional showProject As Boolean = False) As List(Of VelratoWorkspaceGridColumnDefinition)
+    Private Shared Function BuildMovementColumns(context As SilaWorkspaceDashboardContext, Optional showProject As Boolean = False) As List(Of VelratoWorkspaceGridColumnDefinition)
         Dim valueAvailability As VelratoWorkspaceMetricAvailability =
             If(context IsNot Nothing AndAlso context.CanViewAmounts,
                VelratoWorkspaceMetricAvailability.Available,
@@ -390,7 +390,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
                              .SourceExpression = sourceExpression, .Grain = grain})
     End Sub
 
-    Private Shared Function GetCounterpartyCountCaption(context As VelratoWorkspaceDashboardContext) As String
+    Private Shared Function GetCounterpartyCountCaption(context As SilaWorkspaceDashboardContext) As String
         Select Case GetReceiptPerspective(context)
             Case VelratoWorkspaceReceiptAccountPerspective.CreditCounterparty
                 Return "الحسابات الدائنة المحصلة"
@@ -404,7 +404,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
     End Function
 
     Private Shared Function ReceiptMetricCaption(
-        context As VelratoWorkspaceDashboardContext,
+        context As SilaWorkspaceDashboardContext,
         metricKey As String) As String
         ' A null context reads as type 0 and gets the generic captions.
         Select Case If(context Is Nothing, 0, context.DocumentType)
@@ -445,7 +445,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
     End Function
 
     Private Shared Function ReceiptTrendArgumentCaption(
-        context As VelratoWorkspaceDashboardContext) As String
+        context As SilaWorkspaceDashboardContext) As String
         ' A null context or any unlisted dimension uses the receipt-date caption.
         If context Is Nothing Then Return "تاريخ الإيصال"
         Select Case context.InvoiceAnalysisDimension
@@ -481,7 +481,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
     End Function
 
     Private Shared Function ReceiptTrendValueCaption(
-        context As VelratoWorkspaceDashboardContext) As String
+        context As SilaWorkspaceDashboardContext) As String
         Select Case If(context Is Nothing, 0, context.DocumentType)
             Case 8 : Return "قيمة المقبوضات"
             Case 9 : Return "قيمة المدفوعات"
@@ -490,29 +490,29 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
         End Select
     End Function
 
-    Private Shared Function GetCounterpartySourceExpression(context As VelratoWorkspaceDashboardContext) As String
+    Private Shared Function GetCounterpartySourceExpression(context As SilaWorkspaceDashboardContext) As String
         Return "TblEsal." & GetAccountColumnName(context, True)
     End Function
 
-    Private Shared Function GetSettlementAccountSourceExpression(context As VelratoWorkspaceDashboardContext) As String
+    Private Shared Function GetSettlementAccountSourceExpression(context As SilaWorkspaceDashboardContext) As String
         Return "TblEsal." & GetAccountColumnName(context, False)
     End Function
 
-    Private Shared Function GetMovementPrimaryAccountExpression(context As VelratoWorkspaceDashboardContext) As String
+    Private Shared Function GetMovementPrimaryAccountExpression(context As SilaWorkspaceDashboardContext) As String
         Dim columnName As String = GetAccountColumnName(context, True)
         Return If(String.Equals(columnName, "TreeID_da", StringComparison.OrdinalIgnoreCase), "ISNULL(tda.TreeName,N'')", "ISNULL(tma.TreeName,N'')")
     End Function
 
-    Private Shared Function GetMovementSecondaryAccountExpression(context As VelratoWorkspaceDashboardContext) As String
+    Private Shared Function GetMovementSecondaryAccountExpression(context As SilaWorkspaceDashboardContext) As String
         Dim columnName As String = GetAccountColumnName(context, False)
         Return If(String.Equals(columnName, "TreeID_da", StringComparison.OrdinalIgnoreCase), "ISNULL(tda.TreeName,N'')", "ISNULL(tma.TreeName,N'')")
     End Function
 
-    Private Shared Function GetAccountIdExpression(context As VelratoWorkspaceDashboardContext, primary As Boolean) As String
+    Private Shared Function GetAccountIdExpression(context As SilaWorkspaceDashboardContext, primary As Boolean) As String
         Return "e." & GetAccountColumnName(context, primary)
     End Function
 
-    Private Shared Function GetAccountColumnName(context As VelratoWorkspaceDashboardContext, primary As Boolean) As String
+    Private Shared Function GetAccountColumnName(context As SilaWorkspaceDashboardContext, primary As Boolean) As String
         Dim perspective As VelratoWorkspaceReceiptAccountPerspective = GetReceiptPerspective(context)
         Return If(primary,
             VelratoWorkspaceReceiptAnalyticsContract.PrimaryAccountColumn(perspective),
@@ -522,7 +522,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
     ''' <summary>
     ''' A null context resolves as type 0 with the Automatic perspective.
     ''' </summary>
-    Private Shared Function GetReceiptPerspective(context As VelratoWorkspaceDashboardContext) As VelratoWorkspaceReceiptAccountPerspective
+    Private Shared Function GetReceiptPerspective(context As SilaWorkspaceDashboardContext) As VelratoWorkspaceReceiptAccountPerspective
         Dim docType As Integer = If(context Is Nothing, 0, context.DocumentType)
         Dim storedPerspective As VelratoWorkspaceReceiptAccountPerspective =
             If(context Is Nothing, VelratoWorkspaceReceiptAccountPerspective.Automatic, context.ReceiptAccountPerspective)
@@ -585,7 +585,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
     ''' Builds a new list on every call because a SqlParameter can belong to only one
     ''' SqlParameterCollection. Each query sent at the same time needs its own instances.
     ''' </summary>
-    Private Shared Function QueryParameters(context As VelratoWorkspaceDashboardContext) As IEnumerable(Of SqlParameter)
+    Private Shared Function QueryParameters(context As SilaWorkspaceDashboardContext) As IEnumerable(Of SqlParameter)
         Dim fromDate As Date = context.FromDate.Date
         ' The end bound is exclusive and one day past ToDate, so the whole last day is included.
         ' From = To = day D gives [D, D+1). If To is earlier than From, the range shrinks to
@@ -708,7 +708,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
             sql, 30, cancellationToken)
     End Function
 
-    Public Shared Async Function LoadAnalyticsAsync(context As VelratoWorkspaceDashboardContext, Optional cancellationToken As CancellationToken = Nothing) As Task(Of VelratoWorkspaceDashboardSnapshot)
+    Public Shared Async Function LoadAnalyticsAsync(context As SilaWorkspaceDashboardContext, Optional cancellationToken As CancellationToken = Nothing) As Task(Of VelratoWorkspaceDashboardSnapshot)
         Dim snapshot As New VelratoWorkspaceDashboardSnapshot()
         If Not IsSupportedType(context) Then Return snapshot
 
@@ -785,7 +785,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
         Return snapshot
     End Function
 
-    Public Shared Async Function LoadMovementPageAsync(context As VelratoWorkspaceDashboardContext, Optional cancellationToken As CancellationToken = Nothing) As Task(Of VelratoWorkspaceMovementPage)
+    Public Shared Async Function LoadMovementPageAsync(context As SilaWorkspaceDashboardContext, Optional cancellationToken As CancellationToken = Nothing) As Task(Of VelratoWorkspaceMovementPage)
         ' Page index and size are at least 1. A null context gets page 1 of 100.
         Dim page As New VelratoWorkspaceMovementPage() With {
             .PageIndex = Math.Max(1, If(context Is Nothing, 1, context.PageIndex)),

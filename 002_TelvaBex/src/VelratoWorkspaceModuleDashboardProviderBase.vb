@@ -178,8 +178,8 @@ Public MustInherit Class VelratoWorkspaceModuleDashboardProviderBase
         })
     End Sub
 
-    Protected Shared Function DetailColumn(fieldName As String, sourceExpression As String, displayOrder As Integer, Optional formatString As String = "", Optional sensitive As Boolean = False, Optional visible As Boolean = True, Optional allowSummary As Boolean = False, Optional summaryKind As SummaryItemType = SummaryItemType.None, Optional unit As String = "") As VelratoWorkspaceGridColumnDefinition
-        Return New VelratoWorkspaceGridColumnDefinition With {
+    Protected Shared Function DetailColumn(fieldName As String, sourceExpression As String, displayOrder As Integer, Optional formatString As String = "", Optional sensitive As Boolean = False, Optional visible As Boolean = True, Optional allowSummary As Boolean = False, Optional summaryKind As SummaryItemType = SummaryItemType.None, Optional unit As String = "") As SilaWorkspaceGridColumnDefinition
+        Return New SilaWorkspaceGridColumnDefinition With {
             .FieldName = fieldName,
             .Caption = fieldName,
             .SourceExpression = sourceExpression,
@@ -194,7 +194,7 @@ Public MustInherit Class VelratoWorkspaceModuleDashboardProviderBase
         }
     End Function
 
-    Protected Shared Sub SetDetailColumns(snapshot As SilaWorkspaceModuleDashboardSnapshot, ParamArray columns As VelratoWorkspaceGridColumnDefinition())
+    Protected Shared Sub SetDetailColumns(snapshot As SilaWorkspaceModuleDashboardSnapshot, ParamArray columns As SilaWorkspaceGridColumnDefinition())
         If snapshot Is Nothing Then Return
         ' Existing columns are cleared even when no new ones are given. Null entries are dropped.
         snapshot.DetailColumns.Clear()

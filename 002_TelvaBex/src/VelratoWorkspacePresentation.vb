@@ -11,6 +11,9 @@ Public Enum VelratoWorkspaceDashboardMode
     Purchases
     StockDocuments
     Manufacturing
+    Receipts
+    Journals
+    Inventory
 End Enum
 
 Public Enum VelratoWorkspacePeriodMode
@@ -43,6 +46,9 @@ Public Enum VelratoWorkspaceMetricKind
     Count
     Percentage
     Ratio
+    Rate
+    Quantity
+    Currency
 End Enum
 
 Public Enum VelratoWorkspaceMetricAvailability
@@ -50,6 +56,19 @@ Public Enum VelratoWorkspaceMetricAvailability
     NotMapped
     RuntimeError
     NoPermission
+    NoData
+    ' Names the callers use for a value the user may not see; they stand for NoPermission.
+    PermissionDenied = NoPermission
+    Restricted = NoPermission
+    NotAuthorized = NoPermission
+    RequiresPermission = NoPermission
+    RestrictedByPermissions = NoPermission
+    AmountsRestricted = NoPermission
+    AmountsHidden = NoPermission
+    Hidden = NoPermission
+    ' Names the callers use for a value that could not be had; they stand for NoData.
+    MissingData = NoData
+    Unobtainable = NoData
 End Enum
 
 Public Enum VelratoWorkspaceModuleChartKind
@@ -452,29 +471,6 @@ Public NotInheritable Class VelratoWorkspaceNavigationTransaction
     End Sub
 End Class
 
-Public Class VelratoWorkspaceDashboardContext
-    Public Property Mode() As VelratoWorkspaceDashboardMode
-    Public Property DocumentType() As Integer
-    Public Property AuthorizationFingerprint() As String = String.Empty
-    Public Property NavigationVersion() As Long
-    Public Property FromDate() As Date
-    Public Property ToDate() As Date
-    Public Property AnchorDate() As Date
-    Public Property PeriodMode() As VelratoWorkspacePeriodMode = VelratoWorkspacePeriodMode.Month
-    Public Property InvoiceAnalysisDimension() As VelratoWorkspaceInvoiceAnalysisDimension = VelratoWorkspaceInvoiceAnalysisDimension.Daily
-    Public Property DrilldownKey() As String = String.Empty
-    Public Property DrilldownValue() As String = String.Empty
-    Public Property SearchText() As String = String.Empty
-    Public Property CanViewAmounts() As Boolean
-    Public Property CanViewInvoiceMargin() As Boolean
-    Public Property CanDrillDown() As Boolean = True
-    Public Property AggressiveDetailReloadEnabled() As Boolean
-    Public Property PageIndex() As Integer = 1
-    Public Property PageSize() As Integer = 100
-    Public Property RequestVersion() As Long
-    Public Property RequestToken() As Long
-End Class
-
 Public Class VelratoWorkspaceChartBindingDefinition
     Public Property ArgumentMember() As String = String.Empty
     Public Property ValueMember() As String = String.Empty
@@ -542,19 +538,19 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     ''' Document types 1 to 4 carry a remaining balance (FatoraAlbaqy). Both the metrics and the
     ''' movement columns key off this range.
     ''' </summary>
-    Private Shared Function SupportsOutstanding(context As VelratoWorkspaceDashboardContext) As Boolean
+    Private Shared Function SupportsOutstanding(context As SilaWorkspaceDashboardContext) As Boolean
         Return context IsNot Nothing AndAlso
                context.DocumentType >= 1 AndAlso
                context.DocumentType <= 4
     End Function
 
-    Private Shared Function IsSupportedType(context As VelratoWorkspaceDashboardContext) As Boolean
+    Private Shared Function IsSupportedType(context As SilaWorkspaceDashboardContext) As Boolean
         Return context IsNot Nothing AndAlso
                context.DocumentType > 0
     End Function
 
     Private Shared Function BuildInvoiceMetricsQuery(
-        context As VelratoWorkspaceDashboardContext,
+        context As SilaWorkspaceDashboardContext,
         commonFilter As String) As String
         Dim approvedPredicate As String = InvoiceApprovedPredicate
         Dim waitingPredicate As String = InvoiceWaitingPredicate
@@ -590,7 +586,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
 
     Private Shared Sub AddInvoiceMetrics(
         snapshot As VelratoWorkspaceDashboardSnapshot,
-        context As VelratoWorkspaceDashboardContext,
+        context As SilaWorkspaceDashboardContext,
         row As DataRow)
         AddMetric(snapshot, "ApprovedValue", "قيمة المستندات المعتمدة", ReadDecimal(row, "ApprovedValue"),
                   VelratoWorkspaceMetricKind.Amount, context.CanViewAmounts,
@@ -671,7 +667,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
                   "COUNT(TblFatora.FatoraID) WHERE DocumentWait=1 OR FatoraType=2", "StockDocument")
     End Sub
 
-    Friend Shared Function BuildWorkspaceMetricsQuery(context As VelratoWorkspaceDashboardContext) As String
+    Friend Shared Function BuildWorkspaceMetricsQuery(context As SilaWorkspaceDashboardContext) As String
         ' Manufacturing and non-positive document types get no metrics query. ReadWorkspaceMetrics
         ' applies the same gate, so the query and the reader never disagree about which columns
         ' exist.
@@ -689,7 +685,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Friend Shared Function ReadWorkspaceMetrics(
-        context As VelratoWorkspaceDashboardContext,
+        context As SilaWorkspaceDashboardContext,
         row As DataRow) As List(Of VelratoWorkspaceMetric)
         Dim snapshot As New VelratoWorkspaceDashboardSnapshot()
         ' Returns an empty list for the same cases in which BuildWorkspaceMetricsQuery returns an
@@ -709,7 +705,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     ''' <summary>
     ''' Supplies the date and search parameters that the common filter references by name.
     ''' </summary>
-    Friend Shared Function WorkspaceMetricParameters(context As VelratoWorkspaceDashboardContext) As IEnumerable(Of SqlParameter)
+    Friend Shared Function WorkspaceMetricParameters(context As SilaWorkspaceDashboardContext) As IEnumerable(Of SqlParameter)
         Return QueryParameters(context)
     End Function
 
@@ -727,7 +723,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Private Shared Function BuildInvoiceTrendQuery(
-        context As VelratoWorkspaceDashboardContext, commonFilter As String,
+        context As SilaWorkspaceDashboardContext, commonFilter As String,
         approvedPredicate As String, trendValue As String) As String
         ' Book, payment and primary-account analyses have their own query shapes. Only the date,
         ' hour, weekday and status groupings are built here.
@@ -818,7 +814,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Private Shared Function BuildInvoiceBookTrendQuery(
-        context As VelratoWorkspaceDashboardContext, commonFilter As String,
+        context As SilaWorkspaceDashboardContext, commonFilter As String,
         approvedPredicate As String, trendValue As String) As String
         ' Books with an empty name are grouped under a placeholder label. The drilldown value is
         ' the SheetID as text.
@@ -831,7 +827,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
                " GROUP BY s.SheetID,s.SheetName ORDER BY s.SheetID"
     End Function
 
-    Private Shared Function InvoiceTrendArgumentCaption(context As VelratoWorkspaceDashboardContext) As String
+    Private Shared Function InvoiceTrendArgumentCaption(context As SilaWorkspaceDashboardContext) As String
         If context Is Nothing Then
             Return "تاريخ المستند"
         End If
@@ -866,7 +862,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
         End Select
     End Function
 
-    Private Shared Function InvoiceTrendValueCaption(context As VelratoWorkspaceDashboardContext) As String
+    Private Shared Function InvoiceTrendValueCaption(context As SilaWorkspaceDashboardContext) As String
         If context Is Nothing OrElse Not context.CanViewAmounts Then
             Return "عدد المستندات"
         End If
@@ -882,7 +878,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Private Shared Function BuildInvoicePaymentTrendQuery(
-        context As VelratoWorkspaceDashboardContext, commonFilter As String,
+        context As SilaWorkspaceDashboardContext, commonFilter As String,
         approvedPredicate As String) As String
         ' Without amount permission, the chart value falls back to the number of payment rows.
         Dim valueExpression As String = If(context.CanViewAmounts,
@@ -913,7 +909,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Private Shared Function BuildInvoiceAccountTrendQuery(
-        context As VelratoWorkspaceDashboardContext, commonFilter As String,
+        context As SilaWorkspaceDashboardContext, commonFilter As String,
         approvedPredicate As String, trendValue As String) As String
         ' Documents without an account fall into one "no account" bucket whose drilldown value is
         ' that TreeID, typically 0.
@@ -928,7 +924,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Private Shared Function BuildPaymentMethodsQuery(
-        context As VelratoWorkspaceDashboardContext, commonFilter As String,
+        context As SilaWorkspaceDashboardContext, commonFilter As String,
         approvedPredicate As String) As String
         ' The leading comma lets this column slot in after DocumentCount, or vanish when amounts
         ' are hidden.
@@ -985,7 +981,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
         End Select
     End Function
 
-    Private Shared Function InvoiceTrendTitle(context As VelratoWorkspaceDashboardContext) As String
+    Private Shared Function InvoiceTrendTitle(context As SilaWorkspaceDashboardContext) As String
         Dim modeText = If(context.Mode = VelratoWorkspaceDashboardMode.Purchases,
                           "المشتريات", "المبيعات")
         Dim valueText = If(context.CanViewAmounts, "قيمة ", "عدد ")
@@ -1014,7 +1010,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     ''' as parameters.
     ''' </summary>
     Private Shared Function BuildCommonFilter(
-        context As VelratoWorkspaceDashboardContext,
+        context As SilaWorkspaceDashboardContext,
         invoiceAlias As String,
         sheetAlias As String,
         Optional fromParameter As String = "@WorkspaceFromDate",
@@ -1038,7 +1034,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Private Shared Function BuildDrilldownFilter(
-        context As VelratoWorkspaceDashboardContext,
+        context As SilaWorkspaceDashboardContext,
         invoiceAlias As String) As String
         If context Is Nothing OrElse String.IsNullOrWhiteSpace(context.DrilldownKey) Then
             Return String.Empty
@@ -1104,7 +1100,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Private Shared Function BuildMovementColumns(
-        context As VelratoWorkspaceDashboardContext,
+        context As SilaWorkspaceDashboardContext,
         Optional showProject As Boolean = False) As List(Of VelratoWorkspaceGridColumnDefinition)
         ' A Nothing context yields invoice-style columns with amounts marked NoPermission.
         Dim operational = context IsNot Nothing AndAlso IsOperationalMode(context.Mode)
@@ -1305,7 +1301,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
                " AND " & columnExpression & "<" & toParameter
     End Function
 
-    Private Shared Function QueryParameters(context As VelratoWorkspaceDashboardContext) As IEnumerable(Of SqlParameter)
+    Private Shared Function QueryParameters(context As SilaWorkspaceDashboardContext) As IEnumerable(Of SqlParameter)
         ' Period dates are inclusive in the UI and exclusive in the query, so the
         ' end bound is moved to the start of the day after ToDate.
         Dim fromDate As Date = context.FromDate.Date
@@ -1450,7 +1446,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Public Shared Async Function LoadAnalyticsAsync(
-        context As VelratoWorkspaceDashboardContext,
+        context As SilaWorkspaceDashboardContext,
         Optional cancellationToken As CancellationToken = Nothing) As Task(Of VelratoWorkspaceDashboardSnapshot)
         Dim snapshot As New VelratoWorkspaceDashboardSnapshot()
         If Not IsSupportedType(context) Then Return snapshot
@@ -1612,7 +1608,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Public Shared Async Function LoadMovementPageAsync(
-        context As VelratoWorkspaceDashboardContext,
+        context As SilaWorkspaceDashboardContext,
         Optional cancellationToken As CancellationToken = Nothing) As Task(Of VelratoWorkspaceMovementPage)
         ' Page index and size are clamped to at least 1. PageIndex is 1-based.
         Dim page As New VelratoWorkspaceMovementPage() With {
@@ -1671,7 +1667,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Private Shared Async Function LoadOperationalMovementPageAsync(
-        context As VelratoWorkspaceDashboardContext,
+        context As SilaWorkspaceDashboardContext,
         cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
         Dim page As New VelratoWorkspaceMovementPage() With {
             .PageIndex = Math.Max(1, context.PageIndex),
@@ -1718,7 +1714,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Private Shared Async Function LoadOperationalAnalyticsAsync(
-        context As VelratoWorkspaceDashboardContext,
+        context As SilaWorkspaceDashboardContext,
         cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot)
         ' Manufacturing uses the work-order analysis only when TblGarmetraAmal.GarmetraAmalState exists.
         ' Otherwise it falls through to the stock-document analysis filtered by the same document
@@ -1788,7 +1784,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Private Shared Async Function LoadManufacturingAnalyticsAsync(
-        context As VelratoWorkspaceDashboardContext,
+        context As SilaWorkspaceDashboardContext,
         cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot)
         Dim commonFilter As String = BuildCommonFilter(context, "f", "s")
         ' A NULL work-order DocumentType counts as 7777. Work orders use their own access filter,
