@@ -127,7 +127,7 @@ Partial Public Class FrmWorkspaceReceipts
     Private Sub ShowMyWorkReferenceError(ex As Exception)
         ' Cancelled loads show no notice, so closing or switching away produces no error message.
         If myWork Is Nothing OrElse myWork.IsDisposed OrElse TypeOf ex Is OperationCanceledException Then Return
-        myWork.ShowNotice($"تعذر تحميل دفاتر {GetModuleCaption()}. {SilaFailureDiagnostics.CustomerMessage(ex.Message, "أعد المحاولة.")}", True)
+        myWork.ShowNotice($"تعذر تحميل دفاتر {GetModuleCaption()}. {VelratoFailureDiagnostics.CustomerMessage(ex.Message, "أعد المحاولة.")}", True)
     End Sub
 
     Private Sub myWork_ReloadRequested() Handles myWork.ReloadRequested
