@@ -507,7 +507,7 @@ Public Class FrmWorkspaceAccounting
     End Sub
 
     Private Sub ScheduleIdleAutoLoad()
-        If Not VelratoWorkspacePerformanceOptions.AutoLoadAnalytics OrElse VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceIdleAutoLoadCoordinator.SelfHealthState.Normal Then
+        If Not VelratoWorkspacePerformanceOptions.AutoLoadAnalytics OrElse VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceAutoLoadHealthState.Healthy Then
             If dashboard IsNot Nothing Then dashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
             Return
         End If
@@ -564,7 +564,7 @@ Public Class FrmWorkspaceAccounting
         ' it loads movement.
         Interlocked.Increment(_refreshVersion)
         _autoReveal.Abandon()
-        If dashboard IsNot Nothing AndAlso VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceIdleAutoLoadCoordinator.SelfHealthState.Normal Then dashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
+        If dashboard IsNot Nothing AndAlso VelratoWorkspaceIdleAutoLoadCoordinator.HealthState <> VelratoWorkspaceAutoLoadHealthState.Healthy Then dashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
         CancelAndDispose(_analyticsCancellation)
         CancelAndDispose(_movementCancellation)
     End Sub

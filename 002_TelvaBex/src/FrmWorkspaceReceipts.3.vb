@@ -39,7 +39,7 @@ Partial Public Class FrmWorkspaceReceipts
             Where(Function(group) group IsNot Nothing AndAlso group.Commands IsNot Nothing).
             SelectMany(Function(group) group.Commands).
             FirstOrDefault(Function(command) String.Equals(If(command.SourceItem Is Nothing, String.Empty, command.SourceItem.Name), sourceItemName, StringComparison.OrdinalIgnoreCase) OrElse
-                          (command.DocumentInfo IsNot Nothing AndAlso command.DocumentInfo.DocumentID = documentType))
+                          (command.DocumentInfo IsNot Nothing AndAlso command.DocumentInfo.DocumentType = documentType))
         If definition Is Nothing Then
             Return Nothing
         End If

@@ -312,7 +312,7 @@ Partial Public Class FrmWorkspaceSales
             ' An InvoiceTypeValue of 0 shows the command for every invoice type; any other value
             ' limits it to the matching profile type.
             Dim commandDefinitions = groupDefinition.Commands.
-                    Where(Function(commandDefinition) commandDefinition IsNot Nothing AndAlso commandDefinition.SourceItem IsNot Nothing AndAlso commandDefinition.Visible AndAlso (commandDefinition.InvoiceTypeValue = 0 OrElse commandDefinition.InvoiceTypeValue = InvoiceProfile.InvoiceType)).
+                    Where(Function(commandDefinition) commandDefinition IsNot Nothing AndAlso commandDefinition.SourceItem IsNot Nothing AndAlso commandDefinition.Allowed AndAlso (commandDefinition.InvoiceTypeValue = 0 OrElse commandDefinition.InvoiceTypeValue = InvoiceProfile.InvoiceType)).
                     OrderBy(Function(commandDefinition) commandDefinition.ItemOrder).
                     ToList()
 

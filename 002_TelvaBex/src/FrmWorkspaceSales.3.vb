@@ -384,7 +384,7 @@ Partial Public Class FrmWorkspaceSales
             .SelectMany(Function(group) group.Commands) _
             .FirstOrDefault(Function(command) command IsNot Nothing _
                                                AndAlso command.DocumentInfo IsNot Nothing _
-                                               AndAlso command.DocumentInfo.SheetID = documentType _
+                                               AndAlso command.DocumentInfo.DocumentType = documentType _
                                                AndAlso command.SourceItem IsNot Nothing _
                                                AndAlso String.Equals(command.SourceItem.Name, expectedItemName, StringComparison.OrdinalIgnoreCase))
     End Function

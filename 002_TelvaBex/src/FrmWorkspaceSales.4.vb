@@ -157,7 +157,7 @@ Partial Public Class FrmWorkspaceSales
             For Each metricName In {"AwaitingApproval", "AwaitingFulfil", "AwaitingBill", "LateOrders"}
                 Dim currentMetricName = metricName
                 Dim metric = _ordersSnapshot.Metrics.FirstOrDefault(
-                    Function(item) item IsNot Nothing AndAlso item.Name = currentMetricName)
+                    Function(item) item IsNot Nothing AndAlso item.Key = currentMetricName)
                 ' Only visible metrics with a positive value are listed, in the fixed order above.
                 ' A caption is prefixed with the word for orders unless it already starts with it.
                 If metric IsNot Nothing AndAlso metric.IsVisible AndAlso metric.Value > 0 Then

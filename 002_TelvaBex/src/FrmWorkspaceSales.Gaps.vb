@@ -7,4 +7,11 @@ Partial Public Class FrmWorkspaceSales
         WorkspaceRibbonCommands = commands
         If Not String.IsNullOrWhiteSpace(title) Then Text = title
     End Sub
+
+    ' The orders tab needs the order workflow on for this side and access to its tracking command.
+    Private Shared Function CanUserOpenOrders(isPurchases As Boolean) As Boolean
+        Dim settings = VelratoOrderWorkflowSettings.Current(Nothing)
+        Return settings.Enabled AndAlso settings.SideEnabled(isPurchases) AndAlso
+               VelratoWorkspaceAuthorizationService.CanCurrentUserStartResource(If(isPurchases, "BarOrderTrackingShra", "BarOrderTrackingPay"))
+    End Function
 End Class

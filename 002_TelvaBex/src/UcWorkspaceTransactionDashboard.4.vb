@@ -259,7 +259,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
         End If
         ClearError()
         ' The page is reset before the event is raised, so the host reloads from page 1.
-        If resetPage Then ResetPage()
+        If resetPage Then Me.ResetPage()
         RaiseEvent ReloadRequested(resetPage)
     End Sub
 
