@@ -84,7 +84,7 @@ Partial Public Class FrmWorkspaceReceipts
             Dim snapshot = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(
                 Me.SchedulerModuleKey,
                 Async Function(tokenValue As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot)
-                    Return Await ReceiptWorkspaceDashboardDataLoader.LoadAnalyticsAsync(Me._documentModuleService, context, tokenValue).ConfigureAwait(True)
+                    Return Await Me._dashboardProvider.LoadAnalyticsAsync(context, tokenValue).ConfigureAwait(True)
                 End Function,
                 token,
                 SilaWorkspaceAnalyticsSnapshotCache.BuildKey(Me.SchedulerModuleKey, "analytics", context),

@@ -28,7 +28,7 @@ Partial Public Class FrmWorkspaceReceipts
             dashboardData.ClearError()
             Dim result As VelratoWorkspaceMovementPage = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(
                 Me.SchedulerModuleKey,
-                Function(token) Me._workspaceService.GetMovementPageAsync(context, token),
+                Function(token) Me._dashboardProvider.LoadMovementPageAsync(context, token),
                 cancellationToken,
                 SilaWorkspaceAnalyticsSnapshotCache.BuildKey(Me.SchedulerModuleKey, "movement", context),
                 False,
@@ -116,7 +116,7 @@ Partial Public Class FrmWorkspaceReceipts
         ' The lifetime token ties this load to the form, so closing it cancels the load.
         Await Me.MyWorkLoads.LoadAsync(
             Me._lifetimeCancellation.Token,
-            Function(token) Me._workspaceService.LoadMyWorkAsync(documentTypes, documentTypeId, kpiContext, showSharedAmounts, hasDashboardContext, token),
+            Function(token) SilaWorkspaceMyWorkDataService.LoadReceiptMyWorkAsync(documentTypes, hasDashboardContext, showSharedAmounts, token, kpiContext),
             AddressOf BuildWorkspaceOperationError)
     End Sub
 End Class

@@ -25,7 +25,7 @@ Partial Public Class FrmWorkspaceSales
         BeginLoading()
         Try
             dashboard.ClearError()
-            Dim snapshot = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(SchedulerModuleKey, Function(token) dashboard.BuildSnapshotAsync(context, token), cancellationToken, SilaWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "analytics", context), False, "analytics")
+            Dim snapshot = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(SchedulerModuleKey, Function(token) _dashboardProvider.LoadAnalyticsAsync(context, token), cancellationToken, SilaWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "analytics", context), False, "analytics")
             ' Drop the result if this load was cancelled or superseded by a newer one (version
             ' mismatch), the form is closing, or the date selection changed while awaiting.
             If cancellationToken.IsCancellationRequested OrElse loadVersion <> _analyticsVersion OrElse IsDisposed OrElse Disposing OrElse Not MatchesCurrentDateSelection(context) Then
@@ -81,7 +81,7 @@ Partial Public Class FrmWorkspaceSales
         BeginLoading()
         Try
             dashboard.ClearError()
-            Dim page = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(SchedulerModuleKey, Function(token) dashboard.BuildMovementPageAsync(context, token), cancellationToken, SilaWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "movement", context), False, "movement")
+            Dim page = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(SchedulerModuleKey, Function(token) _dashboardProvider.LoadMovementPageAsync(context, token), cancellationToken, SilaWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "movement", context), False, "movement")
             If cancellationToken.IsCancellationRequested OrElse loadVersion <> _movementVersion OrElse IsDisposed OrElse Disposing OrElse Not MatchesCurrentDateSelection(context) Then
                 Return Nothing
             End If
