@@ -319,11 +319,11 @@ Public Class UcWorkspaceInventoryDashboard
         btnLast.Enabled = _pageIndex < _totalPages
     End Sub
 
-    Private Shared Sub ApplyColumnDefinitions(view As GridView, definitions As IEnumerable(Of VelratoWorkspaceGridColumnDefinition), rows As DataTable)
+    Private Shared Sub ApplyColumnDefinitions(view As GridView, definitions As IEnumerable(Of SilaWorkspaceGridColumnDefinition), rows As DataTable)
         If view Is Nothing Then Return
         ' Only visible definitions are indexed. Two visible definitions with the same field name,
         ' ignoring case, make ToDictionary throw.
-        Dim definitionByField = If(definitions, Enumerable.Empty(Of VelratoWorkspaceGridColumnDefinition)()) _
+        Dim definitionByField = If(definitions, Enumerable.Empty(Of SilaWorkspaceGridColumnDefinition)()) _
             .Where(Function(item) item IsNot Nothing AndAlso item.IsVisible) _
             .ToDictionary(Function(item) item.FieldName, StringComparer.OrdinalIgnoreCase)
 
@@ -335,7 +335,7 @@ Public Class UcWorkspaceInventoryDashboard
                 Continue For
             End If
 
-            Dim definition As VelratoWorkspaceGridColumnDefinition = Nothing
+            Dim definition As SilaWorkspaceGridColumnDefinition = Nothing
             Dim columnExists = rows IsNot Nothing AndAlso rows.Columns.Contains(column.FieldName)
             ' A column is shown only if it has a visible definition and the bound table really has
             ' that field. This also guarantees that the table is not null in the branch below.

@@ -404,7 +404,7 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
             .ChartKind = VelratoWorkspaceModuleChartKind.Bar,
             .EmptyMessage = "لا توجد بطاقات حسابات مطابقة للبحث."
         }
-        SetDetailColumns(snapshot, New VelratoWorkspaceGridColumnDefinition() {
+        SetDetailColumns(snapshot, New SilaWorkspaceGridColumnDefinition() {
             DetailColumn("RecordID", "TblTree.TreeID", -1, "", False, False, False,
                 DevExpress.Data.SummaryItemType.None, ""),
             DetailColumn("رقم الحساب", "TblTree.TreeNum", -1, "", False, False, False,

@@ -27,6 +27,6 @@ Public NotInheritable Class VelratoInventoryWorkspaceSnapshot
 
     Public Property LowStockItems As DataTable = New DataTable()
     Public Property LowStockErrorMessage As String = String.Empty
-    Public Property LowStockColumns As List(Of VelratoWorkspaceGridColumnDefinition) =
-        New List(Of VelratoWorkspaceGridColumnDefinition)()
+    Public Property LowStockColumns As List(Of SilaWorkspaceGridColumnDefinition) =
+        New List(Of SilaWorkspaceGridColumnDefinition)()
 End Class

@@ -204,26 +204,26 @@ Public NotInheritable Class VelratoJournalsWorkspaceDataService
         Return result
     End Function
 
-    Private Shared Function BuildMovementColumns(ByVal context As SilaWorkspaceDashboardContext, Optional ByVal showProject As Boolean = False) As List(Of VelratoWorkspaceGridColumnDefinition)
+    Private Shared Function BuildMovementColumns(ByVal context As SilaWorkspaceDashboardContext, Optional ByVal showProject As Boolean = False) As List(Of SilaWorkspaceGridColumnDefinition)
         ' A null context or no amount permission marks the amount columns Restricted.
         Dim amountAvailability As VelratoWorkspaceMetricAvailability = If(context IsNot Nothing AndAlso context.CanViewAmounts, VelratoWorkspaceMetricAvailability.Available, VelratoWorkspaceMetricAvailability.Restricted)
-        Dim result As New List(Of VelratoWorkspaceGridColumnDefinition) From {
-            VelratoWorkspaceGridColumnDefinition.Define("RecordID", "معرف القيد", "TblQaidNo.QaidID", -4, False, False, VelratoWorkspaceMetricAvailability.Available, String.Empty, String.Empty, False),
-            VelratoWorkspaceGridColumnDefinition.Define("SheetID", "معرف الدفتر", "TblQaidNo.DocumentType", -3, False, False, VelratoWorkspaceMetricAvailability.Available, String.Empty, String.Empty, False),
-            VelratoWorkspaceGridColumnDefinition.Define("BaseDocumentType", "نوع المستند", "TblSheet.DocumentType", -2, False, False, VelratoWorkspaceMetricAvailability.Available, String.Empty, String.Empty, False),
-            VelratoWorkspaceGridColumnDefinition.Define("QaidMalyID", "معرف القيد المالي", "TblQaidNo.DocumentID", -1, False, False, VelratoWorkspaceMetricAvailability.Available, String.Empty, String.Empty, False),
-            VelratoWorkspaceGridColumnDefinition.Define("DocumentNo", "الرقم", "TblQaidNo.DocumentNo", 0, True, False, VelratoWorkspaceMetricAvailability.Available, String.Empty, String.Empty, False),
-            VelratoWorkspaceGridColumnDefinition.Define("DocumentDate", "التاريخ", "TblQaidNo.DocumentDate", 1, True, False, VelratoWorkspaceMetricAvailability.Available, "dd/MM/yyyy", String.Empty, False),
-            VelratoWorkspaceGridColumnDefinition.Define("SheetName", "الدفتر", "TblSheet.SheetName", 2, True, False, VelratoWorkspaceMetricAvailability.Available, String.Empty, String.Empty, False),
-            VelratoWorkspaceGridColumnDefinition.Define("PrimaryAccountName", "الحساب المدين", "Largest debit TblQaid.TreeID", 3, True, False, VelratoWorkspaceMetricAvailability.Available, String.Empty, String.Empty, False),
-            VelratoWorkspaceGridColumnDefinition.Define("SecondaryAccountName", "الحساب الدائن", "Largest credit TblQaid.TreeID", 4, True, False, VelratoWorkspaceMetricAvailability.Available, String.Empty, String.Empty, False),
-            VelratoWorkspaceGridColumnDefinition.Define("Amount", "إجمالي المدين", "SUM(TblQaid.ma)", 5, True, True, amountAvailability, "N2", "SystemCurrency", False),
-            VelratoWorkspaceGridColumnDefinition.Define("SecondaryAmount", "إجمالي الدائن", "SUM(TblQaid.da)", 6, True, True, amountAvailability, "N2", "SystemCurrency", False),
-            VelratoWorkspaceGridColumnDefinition.Define("DocumentStatus", "الحالة", "TblQaidNo.DocumentWait", 7, True, False, VelratoWorkspaceMetricAvailability.Available, String.Empty, String.Empty, False)
+        Dim result As New List(Of SilaWorkspaceGridColumnDefinition) From {
+            SilaWorkspaceGridColumnDefinition.Define("RecordID", "معرف القيد", "TblQaidNo.QaidID", -4, False, False, VelratoWorkspaceMetricAvailability.Available, String.Empty, String.Empty, False),
+            SilaWorkspaceGridColumnDefinition.Define("SheetID", "معرف الدفتر", "TblQaidNo.DocumentType", -3, False, False, VelratoWorkspaceMetricAvailability.Available, String.Empty, String.Empty, False),
+            SilaWorkspaceGridColumnDefinition.Define("BaseDocumentType", "نوع المستند", "TblSheet.DocumentType", -2, False, False, VelratoWorkspaceMetricAvailability.Available, String.Empty, String.Empty, False),
+            SilaWorkspaceGridColumnDefinition.Define("QaidMalyID", "معرف القيد المالي", "TblQaidNo.DocumentID", -1, False, False, VelratoWorkspaceMetricAvailability.Available, String.Empty, String.Empty, False),
+            SilaWorkspaceGridColumnDefinition.Define("DocumentNo", "الرقم", "TblQaidNo.DocumentNo", 0, True, False, VelratoWorkspaceMetricAvailability.Available, String.Empty, String.Empty, False),
+            SilaWorkspaceGridColumnDefinition.Define("DocumentDate", "التاريخ", "TblQaidNo.DocumentDate", 1, True, False, VelratoWorkspaceMetricAvailability.Available, "dd/MM/yyyy", String.Empty, False),
+            SilaWorkspaceGridColumnDefinition.Define("SheetName", "الدفتر", "TblSheet.SheetName", 2, True, False, VelratoWorkspaceMetricAvailability.Available, String.Empty, String.Empty, False),
+            SilaWorkspaceGridColumnDefinition.Define("PrimaryAccountName", "الحساب المدين", "Largest debit TblQaid.TreeID", 3, True, False, VelratoWorkspaceMetricAvailability.Available, String.Empty, String.Empty, False),
+            SilaWorkspaceGridColumnDefinition.Define("SecondaryAccountName", "الحساب الدائن", "Largest credit TblQaid.TreeID", 4, True, False, VelratoWorkspaceMetricAvailability.Available, String.Empty, String.Empty, False),
+            SilaWorkspaceGridColumnDefinition.Define("Amount", "إجمالي المدين", "SUM(TblQaid.ma)", 5, True, True, amountAvailability, "N2", "SystemCurrency", False),
+            SilaWorkspaceGridColumnDefinition.Define("SecondaryAmount", "إجمالي الدائن", "SUM(TblQaid.da)", 6, True, True, amountAvailability, "N2", "SystemCurrency", False),
+            SilaWorkspaceGridColumnDefinition.Define("DocumentStatus", "الحالة", "TblQaidNo.DocumentWait", 7, True, False, VelratoWorkspaceMetricAvailability.Available, String.Empty, String.Empty, False)
         }
 
         If showProject Then
-            result.Add(VelratoWorkspaceGridColumnDefinition.Define("ProjectName", "المشروع", "TblProject.ProjectName via TblQaid.ProjectID", 8, True, False, VelratoWorkspaceMetricAvailability.Available, String.Empty, String.Empty, False))
+            result.Add(SilaWorkspaceGridColumnDefinition.Define("ProjectName", "المشروع", "TblProject.ProjectName via TblQaid.ProjectID", 8, True, False, VelratoWorkspaceMetricAvailability.Available, String.Empty, String.Empty, False))
         End If
 
         Return result

@@ -338,7 +338,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
                "WHEN 5 THEN N'السبت' ELSE N'الأحد' END"
     End Function
 
-    Private Shared Function BuildMovementColumns(context As SilaWorkspaceDashboardContext, Optional showProject As Boolean = False) As List(Of VelratoWorkspaceGridColumnDefinition)
+    Private Shared Function BuildMovementColumns(context As SilaWorkspaceDashboardContext, Optional showProject As Boolean = False) As List(Of SilaWorkspaceGridColumnDefinition)
         Dim valueAvailability As VelratoWorkspaceMetricAvailability =
             If(context IsNot Nothing AndAlso context.CanViewAmounts,
                VelratoWorkspaceMetricAvailability.Available,
@@ -357,20 +357,20 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
                 primaryColumn = "الحساب المصدر الدائن"
                 secondaryColumn = "الحساب الوجهة المدين"
         End Select
-        Dim columns As New List(Of VelratoWorkspaceGridColumnDefinition) From {
-            VelratoWorkspaceGridColumnDefinition.Define("RecordID", "المعرف", "TblEsal.EsalID", -3, False, False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("SheetID", "معرف الدفتر", "TblEsal.DocumentType", -2, False, False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("BaseDocumentType", "نوع المستند", "TblSheet.DocumentType", -1, False, False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("DocumentNo", "الرقم", "TblEsal.DocumentNo", 0, True, False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("DocumentDate", "التاريخ", "TblEsal.DocumentDate", 1, True, False, VelratoWorkspaceMetricAvailability.Available, "dd/MM/yyyy", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("SheetName", "الدفتر", "TblSheet.SheetName", 2, True, False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("PrimaryAccountName", primaryColumn, GetCounterpartySourceExpression(context), 3, True, False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("SecondaryAccountName", secondaryColumn, GetSettlementAccountSourceExpression(context), 4, True, False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("Amount", "القيمة", "TblEsal.EsalAlQema", 5, True, True, valueAvailability, "N2", "SystemCurrency", False),
-            VelratoWorkspaceGridColumnDefinition.Define("DocumentStatus", "الحالة", "TblEsal.DocumentWait", 7, True, False, VelratoWorkspaceMetricAvailability.Available, "", "", False)
+        Dim columns As New List(Of SilaWorkspaceGridColumnDefinition) From {
+            SilaWorkspaceGridColumnDefinition.Define("RecordID", "المعرف", "TblEsal.EsalID", -3, False, False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
+            SilaWorkspaceGridColumnDefinition.Define("SheetID", "معرف الدفتر", "TblEsal.DocumentType", -2, False, False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
+            SilaWorkspaceGridColumnDefinition.Define("BaseDocumentType", "نوع المستند", "TblSheet.DocumentType", -1, False, False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
+            SilaWorkspaceGridColumnDefinition.Define("DocumentNo", "الرقم", "TblEsal.DocumentNo", 0, True, False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
+            SilaWorkspaceGridColumnDefinition.Define("DocumentDate", "التاريخ", "TblEsal.DocumentDate", 1, True, False, VelratoWorkspaceMetricAvailability.Available, "dd/MM/yyyy", "", False),
+            SilaWorkspaceGridColumnDefinition.Define("SheetName", "الدفتر", "TblSheet.SheetName", 2, True, False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
+            SilaWorkspaceGridColumnDefinition.Define("PrimaryAccountName", primaryColumn, GetCounterpartySourceExpression(context), 3, True, False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
+            SilaWorkspaceGridColumnDefinition.Define("SecondaryAccountName", secondaryColumn, GetSettlementAccountSourceExpression(context), 4, True, False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
+            SilaWorkspaceGridColumnDefinition.Define("Amount", "القيمة", "TblEsal.EsalAlQema", 5, True, True, valueAvailability, "N2", "SystemCurrency", False),
+            SilaWorkspaceGridColumnDefinition.Define("DocumentStatus", "الحالة", "TblEsal.DocumentWait", 7, True, False, VelratoWorkspaceMetricAvailability.Available, "", "", False)
         }
         If showProject Then
-            columns.Add(VelratoWorkspaceGridColumnDefinition.Define(
+            columns.Add(SilaWorkspaceGridColumnDefinition.Define(
                 "ProjectName", "المشروع",
                 "TblProject.ProjectName via TblEsal.ProjectID", 8, True, False,
                 VelratoWorkspaceMetricAvailability.Available, "", "", False))

@@ -83,7 +83,7 @@ Partial Public NotInheritable Class VelratoWorkspaceDashboardSnapshot
     Public Property TrendDrilldownKey As String = String.Empty
     Public Property TrendBinding As New VelratoWorkspaceChartBindingDefinition()
     Public Property Alerts As New DataTable()
-    Public Property MovementColumns As New List(Of VelratoWorkspaceGridColumnDefinition)()
+    Public Property MovementColumns As New List(Of SilaWorkspaceGridColumnDefinition)()
     Public Property Capabilities As New SilaWorkspaceDashboardCapabilities()
     Public Property TrendUsesAmount As Boolean = True
     ''' <summary>
@@ -94,7 +94,7 @@ End Class
 
 Public NotInheritable Class VelratoWorkspaceMovementPage
     Public Property Rows As New DataTable()
-    Public Property Columns As New List(Of VelratoWorkspaceGridColumnDefinition)()
+    Public Property Columns As New List(Of SilaWorkspaceGridColumnDefinition)()
     Public Property TotalRows As Integer
     Public Property PageIndex As Integer = 1
     Public Property PageSize As Integer = 100

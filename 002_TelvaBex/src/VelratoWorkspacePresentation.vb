@@ -158,65 +158,6 @@ Public NotInheritable Class VelratoWorkspacePageRequestGuard
     End Sub
 End Class
 
-Public Class VelratoWorkspaceGridColumnDefinition
-    Public Property FieldName() As String = String.Empty
-    Public Property Caption() As String = String.Empty
-    Public Property SourceExpression() As String = String.Empty
-    Public Property Index() As Integer = 0
-    Public Property Visible() As Boolean = True
-    Public Property Sensitive() As Boolean = False
-    Public Property Availability() As VelratoWorkspaceMetricAvailability = VelratoWorkspaceMetricAvailability.Available
-    Public Property DisplayFormat() As String = String.Empty
-    Public Property Unit() As String = String.Empty
-    Public Property AllowGroup() As Boolean = False
-    Public Property VisibleIndex() As Integer = 0
-    Public Property Width() As Integer = 0
-    Public Property SortIndex() As Integer = -1
-    Public Property SortOrder() As DevExpress.Data.ColumnSortOrder = DevExpress.Data.ColumnSortOrder.None
-    Public Property GroupIndex() As Integer = -1
-    Public Property FixedKind() As DevExpress.XtraGrid.Columns.FixedKind = DevExpress.XtraGrid.Columns.FixedKind.None
-    Public Property OptionsFilterMode() As DevExpress.XtraGrid.Columns.ColumnFilterMode = DevExpress.XtraGrid.Columns.ColumnFilterMode.Value
-
-    Public Shared Function Define(fieldName As String,
-                                  caption As String,
-                                  sourceExpression As String,
-                                  index As Integer,
-                                  visible As Boolean,
-                                  Optional sensitive As Boolean = False,
-                                  Optional availability As VelratoWorkspaceMetricAvailability = VelratoWorkspaceMetricAvailability.Available,
-                                  Optional displayFormat As String = "",
-                                  Optional unit As String = "",
-                                  Optional allowGroup As Boolean = False,
-                                  Optional visibleIndex As Integer = 0,
-                                  Optional width As Integer = 0,
-                                  Optional sortIndex As Integer = -1,
-                                  Optional sortOrder As DevExpress.Data.ColumnSortOrder = DevExpress.Data.ColumnSortOrder.None,
-                                  Optional groupIndex As Integer = -1,
-                                  Optional fixedKind As DevExpress.XtraGrid.Columns.FixedKind = DevExpress.XtraGrid.Columns.FixedKind.None,
-                                  Optional optionsFilterMode As DevExpress.XtraGrid.Columns.ColumnFilterMode =
-                                      DevExpress.XtraGrid.Columns.ColumnFilterMode.Value) As VelratoWorkspaceGridColumnDefinition
-        Return New VelratoWorkspaceGridColumnDefinition() With {
-            .FieldName = fieldName,
-            .Caption = caption,
-            .SourceExpression = sourceExpression,
-            .Index = index,
-            .Visible = visible,
-            .Sensitive = sensitive,
-            .Availability = availability,
-            .DisplayFormat = displayFormat,
-            .Unit = unit,
-            .AllowGroup = allowGroup,
-            .VisibleIndex = visibleIndex,
-            .Width = width,
-            .SortIndex = sortIndex,
-            .SortOrder = sortOrder,
-            .GroupIndex = groupIndex,
-            .FixedKind = fixedKind,
-            .OptionsFilterMode = optionsFilterMode
-        }
-    End Function
-End Class
-
 Partial Public Class VelratoWorkspaceDateRange
     Public Property StartDate() As Date
     Public Property EndDate() As Date
@@ -1101,7 +1042,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
 
     Private Shared Function BuildMovementColumns(
         context As SilaWorkspaceDashboardContext,
-        Optional showProject As Boolean = False) As List(Of VelratoWorkspaceGridColumnDefinition)
+        Optional showProject As Boolean = False) As List(Of SilaWorkspaceGridColumnDefinition)
         ' A Nothing context yields invoice-style columns with amounts marked NoPermission.
         Dim operational = context IsNot Nothing AndAlso IsOperationalMode(context.Mode)
         Dim sourceAccountCaption As String = "الحساب المرتبط"
@@ -1116,40 +1057,40 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
                                     VelratoWorkspaceMetricAvailability.NoPermission)
         ' Negative indexes mark the hidden key columns that the grid needs for opening a document.
         ' Each FieldName must match a column alias in the movement queries.
-        Dim columns As New List(Of VelratoWorkspaceGridColumnDefinition) From {
-            VelratoWorkspaceGridColumnDefinition.Define("RecordID", "المعرف", "TblFatora.FatoraID", -3, False,
+        Dim columns As New List(Of SilaWorkspaceGridColumnDefinition) From {
+            SilaWorkspaceGridColumnDefinition.Define("RecordID", "المعرف", "TblFatora.FatoraID", -3, False,
                 False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("SheetID", "معرف الدفتر", "TblFatora.DocumentType", -2, False,
+            SilaWorkspaceGridColumnDefinition.Define("SheetID", "معرف الدفتر", "TblFatora.DocumentType", -2, False,
                 False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("BaseDocumentType", "نوع المستند", "TblSheet.DocumentType", -1, False,
+            SilaWorkspaceGridColumnDefinition.Define("BaseDocumentType", "نوع المستند", "TblSheet.DocumentType", -1, False,
                 False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("DocumentNo", "الرقم", "TblFatora.DocumentNo", 0, True,
+            SilaWorkspaceGridColumnDefinition.Define("DocumentNo", "الرقم", "TblFatora.DocumentNo", 0, True,
                 False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("DocumentDate", "التاريخ", "TblFatora.DocumentDate", 1, True,
+            SilaWorkspaceGridColumnDefinition.Define("DocumentDate", "التاريخ", "TblFatora.DocumentDate", 1, True,
                 False, VelratoWorkspaceMetricAvailability.Available, "dd/MM/yyyy", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("SheetName", "الدفتر", "TblSheet.SheetName", 2, True,
+            SilaWorkspaceGridColumnDefinition.Define("SheetName", "الدفتر", "TblSheet.SheetName", 2, True,
                 False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("PrimaryAccountName", sourceAccountCaption, "TblTree.TreeName via TblFatora.TreeID", 3, True,
+            SilaWorkspaceGridColumnDefinition.Define("PrimaryAccountName", sourceAccountCaption, "TblTree.TreeName via TblFatora.TreeID", 3, True,
                 False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("SecondaryAccountName", "الحساب المقابل", "Not applicable to invoice headers", 4, False,
+            SilaWorkspaceGridColumnDefinition.Define("SecondaryAccountName", "الحساب المقابل", "Not applicable to invoice headers", 4, False,
                 False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("DocumentStatus", "الحالة", "TblFatora.DocumentWait and TblFatora.FatoraType", 7, True,
+            SilaWorkspaceGridColumnDefinition.Define("DocumentStatus", "الحالة", "TblFatora.DocumentWait and TblFatora.FatoraType", 7, True,
                 False, VelratoWorkspaceMetricAvailability.Available, "", "", False)
         }
         ' LineCount and Amount share index 5, since only one of them is added.
         If operational Then
-            columns.Add(VelratoWorkspaceGridColumnDefinition.Define(
+            columns.Add(SilaWorkspaceGridColumnDefinition.Define(
                 "LineCount", "بنود الحركة",
                 "COUNT(TblFatoraHaraka rows where HideRow<>1)",
                 5, True, False, VelratoWorkspaceMetricAvailability.Available, "", "Count", False))
         Else
-            columns.Add(VelratoWorkspaceGridColumnDefinition.Define("Amount", "الصافي", "TblFatora.FatoraAlsafy", 5, True, True, amountAvailability, "N2", "SystemCurrency", False))
+            columns.Add(SilaWorkspaceGridColumnDefinition.Define("Amount", "الصافي", "TblFatora.FatoraAlsafy", 5, True, True, amountAvailability, "N2", "SystemCurrency", False))
             ' The outstanding column is visible only for document types 1 to 4, matching the
             ' metrics.
-            columns.Add(VelratoWorkspaceGridColumnDefinition.Define("SecondaryAmount", "المتبقي", "TblFatora.FatoraAlbaqy", 6, SupportsOutstanding(context), True, amountAvailability, "N2", "SystemCurrency", False))
+            columns.Add(SilaWorkspaceGridColumnDefinition.Define("SecondaryAmount", "المتبقي", "TblFatora.FatoraAlbaqy", 6, SupportsOutstanding(context), True, amountAvailability, "N2", "SystemCurrency", False))
         End If
         If showProject Then
-            columns.Add(VelratoWorkspaceGridColumnDefinition.Define("ProjectName", "المشروع", "TblProject.ProjectName via TblFatora.ProjectID", 8, True, False, VelratoWorkspaceMetricAvailability.Available, "", "", False))
+            columns.Add(SilaWorkspaceGridColumnDefinition.Define("ProjectName", "المشروع", "TblProject.ProjectName via TblFatora.ProjectID", 8, True, False, VelratoWorkspaceMetricAvailability.Available, "", "", False))
         End If
 
         Return columns
