@@ -238,4 +238,23 @@ Partial Public Class FrmWorkspaceReceipts
         Next
         _generatedModuleGroups.Clear()
     End Sub
+
+    ' The reference load hands its allowed sheets and type names to these two, inside one ribbon update.
+    Private Sub ConfigureLoadedSheets(ownerForm As FrmMain, sheets As DataTable)
+        BuildDocumentRibbon(sheets)
+        If ownerForm IsNot Nothing Then ownerForm.RefreshWorkspaceShortcutMenuCandidates(Me)
+        ApplyRibbonLayout()
+    End Sub
+
+    Private Sub ConfigureLoadedTypes(types As DataTable)
+        CacheDocumentTypeNames(types)
+        ConfigureSharedCommands()
+    End Sub
+
+    ' The profile's first type leads; without one, the first type that is not a voucher.
+    Private Sub ActivatePrimaryDocumentType()
+        Dim primary = If(ReceiptProfile Is Nothing, 0, ReceiptProfile.PrimaryDocumentType)
+        If primary <= 0 Then primary = _documentTypes.FirstOrDefault(Function(value) Not IsVoucherDocumentType(value))
+        _activeDocumentType = primary
+    End Sub
 End Class
