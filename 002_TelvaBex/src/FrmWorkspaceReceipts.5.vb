@@ -13,7 +13,7 @@ Partial Public Class FrmWorkspaceReceipts
     Implements ISilaWorkspaceModuleLifecycle
     Implements ISilaWorkspacePersistentViewModule
 
-    Private Async Function PrepareMovementAsync(context As VelratoWorkspaceDashboardContext, externalToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
+    Private Async Function PrepareMovementAsync(context As SilaWorkspaceDashboardContext, externalToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
         Dim dashboardData = Me.dashboard
         If Not Me._canViewDashboard OrElse dashboardData Is Nothing Then Return Nothing
 
@@ -28,7 +28,7 @@ Partial Public Class FrmWorkspaceReceipts
             dashboardData.ClearError()
             Dim result As VelratoWorkspaceMovementPage = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(
                 Me.SchedulerModuleKey,
-                Function(token) Me._workspaceService.GetMovementPageAsync(context, token),
+                Function(token) Me._dashboardProvider.LoadMovementPageAsync(context, token),
                 cancellationToken,
                 SilaWorkspaceAnalyticsSnapshotCache.BuildKey(Me.SchedulerModuleKey, "movement", context),
                 False,
@@ -116,7 +116,7 @@ Partial Public Class FrmWorkspaceReceipts
         ' The lifetime token ties this load to the form, so closing it cancels the load.
         Await Me.MyWorkLoads.LoadAsync(
             Me._lifetimeCancellation.Token,
-            Function(token) Me._workspaceService.LoadMyWorkAsync(documentTypes, documentTypeId, kpiContext, showSharedAmounts, hasDashboardContext, token),
+            Function(token) SilaWorkspaceMyWorkDataService.LoadReceiptMyWorkAsync(documentTypes, hasDashboardContext, showSharedAmounts, token, kpiContext),
             AddressOf BuildWorkspaceOperationError)
     End Sub
 End Class

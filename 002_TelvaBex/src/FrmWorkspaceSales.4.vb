@@ -25,7 +25,7 @@ Partial Public Class FrmWorkspaceSales
 
     Private NotInheritable Class AutoAnalyticsPayload
         Public Property Snapshot() As VelratoWorkspaceDashboardSnapshot
-        Public Property Context() As VelratoWorkspaceDashboardContext
+        Public Property Context() As SilaWorkspaceDashboardContext
     End Class
 
 #Region "Orders workflow"
@@ -157,7 +157,7 @@ Partial Public Class FrmWorkspaceSales
             For Each metricName In {"AwaitingApproval", "AwaitingFulfil", "AwaitingBill", "LateOrders"}
                 Dim currentMetricName = metricName
                 Dim metric = _ordersSnapshot.Metrics.FirstOrDefault(
-                    Function(item) item IsNot Nothing AndAlso item.Name = currentMetricName)
+                    Function(item) item IsNot Nothing AndAlso item.Key = currentMetricName)
                 ' Only visible metrics with a positive value are listed, in the fixed order above.
                 ' A caption is prefixed with the word for orders unless it already starts with it.
                 If metric IsNot Nothing AndAlso metric.IsVisible AndAlso metric.Value > 0 Then
@@ -231,9 +231,9 @@ Partial Public Class FrmWorkspaceSales
         BeginMyWorkLoad()
     End Sub
 
-    Private Function CreateMyWorkKpiContext(documentType As Integer) As VelratoWorkspaceDashboardContext
+    Private Function CreateMyWorkKpiContext(documentType As Integer) As SilaWorkspaceDashboardContext
         Dim week = VelratoWorkspaceDateRangeHelper.CurrentWeek(Nothing)
-        Dim context As New VelratoWorkspaceDashboardContext With {
+        Dim context As New SilaWorkspaceDashboardContext With {
             .Mode = InvoiceProfile.DashboardMode,
             .DocumentType = documentType,
             .FromDate = week.FromDate,

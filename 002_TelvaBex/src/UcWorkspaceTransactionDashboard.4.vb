@@ -259,7 +259,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
         End If
         ClearError()
         ' The page is reset before the event is raised, so the host reloads from page 1.
-        If resetPage Then ResetPage()
+        If resetPage Then Me.ResetPage()
         RaiseEvent ReloadRequested(resetPage)
     End Sub
 
@@ -404,8 +404,8 @@ Partial Public Class UcWorkspaceTransactionDashboard
         ' In receipts mode this button selects the party dimension; elsewhere it selects the
         ' method dimension.
         Dim paymentDimension = If(_mode = VelratoWorkspaceDashboardMode.Receipts,
-                                  VelratoWorkspaceInvoiceAnalysisDimension.Party,
-                                  VelratoWorkspaceInvoiceAnalysisDimension.Method)
+                                  VelratoWorkspaceInvoiceAnalysisDimension.PrimaryAccount,
+                                  VelratoWorkspaceInvoiceAnalysisDimension.PaymentMethod)
         SelectInvoiceAnalysisDimension(paymentDimension, True)
     End Sub
 

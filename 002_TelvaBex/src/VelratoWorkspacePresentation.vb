@@ -11,6 +11,9 @@ Public Enum VelratoWorkspaceDashboardMode
     Purchases
     StockDocuments
     Manufacturing
+    Receipts
+    Journals
+    Inventory
 End Enum
 
 Public Enum VelratoWorkspacePeriodMode
@@ -43,6 +46,9 @@ Public Enum VelratoWorkspaceMetricKind
     Count
     Percentage
     Ratio
+    Rate
+    Quantity
+    Currency
 End Enum
 
 Public Enum VelratoWorkspaceMetricAvailability
@@ -50,6 +56,19 @@ Public Enum VelratoWorkspaceMetricAvailability
     NotMapped
     RuntimeError
     NoPermission
+    NoData
+    ' Names the callers use for a value the user may not see; they stand for NoPermission.
+    PermissionDenied = NoPermission
+    Restricted = NoPermission
+    NotAuthorized = NoPermission
+    RequiresPermission = NoPermission
+    RestrictedByPermissions = NoPermission
+    AmountsRestricted = NoPermission
+    AmountsHidden = NoPermission
+    Hidden = NoPermission
+    ' Names the callers use for a value that could not be had; they stand for NoData.
+    MissingData = NoData
+    Unobtainable = NoData
 End Enum
 
 Public Enum VelratoWorkspaceModuleChartKind
@@ -137,65 +156,6 @@ Public NotInheritable Class VelratoWorkspacePageRequestGuard
     Public Sub Invalidate()
         Interlocked.Increment(_version)
     End Sub
-End Class
-
-Public Class VelratoWorkspaceGridColumnDefinition
-    Public Property FieldName() As String = String.Empty
-    Public Property Caption() As String = String.Empty
-    Public Property SourceExpression() As String = String.Empty
-    Public Property Index() As Integer = 0
-    Public Property Visible() As Boolean = True
-    Public Property Sensitive() As Boolean = False
-    Public Property Availability() As VelratoWorkspaceMetricAvailability = VelratoWorkspaceMetricAvailability.Available
-    Public Property DisplayFormat() As String = String.Empty
-    Public Property Unit() As String = String.Empty
-    Public Property AllowGroup() As Boolean = False
-    Public Property VisibleIndex() As Integer = 0
-    Public Property Width() As Integer = 0
-    Public Property SortIndex() As Integer = -1
-    Public Property SortOrder() As DevExpress.Data.ColumnSortOrder = DevExpress.Data.ColumnSortOrder.None
-    Public Property GroupIndex() As Integer = -1
-    Public Property FixedKind() As DevExpress.XtraGrid.Columns.FixedKind = DevExpress.XtraGrid.Columns.FixedKind.None
-    Public Property OptionsFilterMode() As DevExpress.XtraGrid.Columns.ColumnFilterMode = DevExpress.XtraGrid.Columns.ColumnFilterMode.Value
-
-    Public Shared Function Define(fieldName As String,
-                                  caption As String,
-                                  sourceExpression As String,
-                                  index As Integer,
-                                  visible As Boolean,
-                                  Optional sensitive As Boolean = False,
-                                  Optional availability As VelratoWorkspaceMetricAvailability = VelratoWorkspaceMetricAvailability.Available,
-                                  Optional displayFormat As String = "",
-                                  Optional unit As String = "",
-                                  Optional allowGroup As Boolean = False,
-                                  Optional visibleIndex As Integer = 0,
-                                  Optional width As Integer = 0,
-                                  Optional sortIndex As Integer = -1,
-                                  Optional sortOrder As DevExpress.Data.ColumnSortOrder = DevExpress.Data.ColumnSortOrder.None,
-                                  Optional groupIndex As Integer = -1,
-                                  Optional fixedKind As DevExpress.XtraGrid.Columns.FixedKind = DevExpress.XtraGrid.Columns.FixedKind.None,
-                                  Optional optionsFilterMode As DevExpress.XtraGrid.Columns.ColumnFilterMode =
-                                      DevExpress.XtraGrid.Columns.ColumnFilterMode.Value) As VelratoWorkspaceGridColumnDefinition
-        Return New VelratoWorkspaceGridColumnDefinition() With {
-            .FieldName = fieldName,
-            .Caption = caption,
-            .SourceExpression = sourceExpression,
-            .Index = index,
-            .Visible = visible,
-            .Sensitive = sensitive,
-            .Availability = availability,
-            .DisplayFormat = displayFormat,
-            .Unit = unit,
-            .AllowGroup = allowGroup,
-            .VisibleIndex = visibleIndex,
-            .Width = width,
-            .SortIndex = sortIndex,
-            .SortOrder = sortOrder,
-            .GroupIndex = groupIndex,
-            .FixedKind = fixedKind,
-            .OptionsFilterMode = optionsFilterMode
-        }
-    End Function
 End Class
 
 Partial Public Class VelratoWorkspaceDateRange
@@ -452,29 +412,6 @@ Public NotInheritable Class VelratoWorkspaceNavigationTransaction
     End Sub
 End Class
 
-Public Class VelratoWorkspaceDashboardContext
-    Public Property Mode() As VelratoWorkspaceDashboardMode
-    Public Property DocumentType() As Integer
-    Public Property AuthorizationFingerprint() As String = String.Empty
-    Public Property NavigationVersion() As Long
-    Public Property FromDate() As Date
-    Public Property ToDate() As Date
-    Public Property AnchorDate() As Date
-    Public Property PeriodMode() As VelratoWorkspacePeriodMode = VelratoWorkspacePeriodMode.Month
-    Public Property InvoiceAnalysisDimension() As VelratoWorkspaceInvoiceAnalysisDimension = VelratoWorkspaceInvoiceAnalysisDimension.Daily
-    Public Property DrilldownKey() As String = String.Empty
-    Public Property DrilldownValue() As String = String.Empty
-    Public Property SearchText() As String = String.Empty
-    Public Property CanViewAmounts() As Boolean
-    Public Property CanViewInvoiceMargin() As Boolean
-    Public Property CanDrillDown() As Boolean = True
-    Public Property AggressiveDetailReloadEnabled() As Boolean
-    Public Property PageIndex() As Integer = 1
-    Public Property PageSize() As Integer = 100
-    Public Property RequestVersion() As Long
-    Public Property RequestToken() As Long
-End Class
-
 Public Class VelratoWorkspaceChartBindingDefinition
     Public Property ArgumentMember() As String = String.Empty
     Public Property ValueMember() As String = String.Empty
@@ -542,19 +479,19 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     ''' Document types 1 to 4 carry a remaining balance (FatoraAlbaqy). Both the metrics and the
     ''' movement columns key off this range.
     ''' </summary>
-    Private Shared Function SupportsOutstanding(context As VelratoWorkspaceDashboardContext) As Boolean
+    Private Shared Function SupportsOutstanding(context As SilaWorkspaceDashboardContext) As Boolean
         Return context IsNot Nothing AndAlso
                context.DocumentType >= 1 AndAlso
                context.DocumentType <= 4
     End Function
 
-    Private Shared Function IsSupportedType(context As VelratoWorkspaceDashboardContext) As Boolean
+    Private Shared Function IsSupportedType(context As SilaWorkspaceDashboardContext) As Boolean
         Return context IsNot Nothing AndAlso
                context.DocumentType > 0
     End Function
 
     Private Shared Function BuildInvoiceMetricsQuery(
-        context As VelratoWorkspaceDashboardContext,
+        context As SilaWorkspaceDashboardContext,
         commonFilter As String) As String
         Dim approvedPredicate As String = InvoiceApprovedPredicate
         Dim waitingPredicate As String = InvoiceWaitingPredicate
@@ -590,7 +527,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
 
     Private Shared Sub AddInvoiceMetrics(
         snapshot As VelratoWorkspaceDashboardSnapshot,
-        context As VelratoWorkspaceDashboardContext,
+        context As SilaWorkspaceDashboardContext,
         row As DataRow)
         AddMetric(snapshot, "ApprovedValue", "قيمة المستندات المعتمدة", ReadDecimal(row, "ApprovedValue"),
                   VelratoWorkspaceMetricKind.Amount, context.CanViewAmounts,
@@ -671,7 +608,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
                   "COUNT(TblFatora.FatoraID) WHERE DocumentWait=1 OR FatoraType=2", "StockDocument")
     End Sub
 
-    Friend Shared Function BuildWorkspaceMetricsQuery(context As VelratoWorkspaceDashboardContext) As String
+    Friend Shared Function BuildWorkspaceMetricsQuery(context As SilaWorkspaceDashboardContext) As String
         ' Manufacturing and non-positive document types get no metrics query. ReadWorkspaceMetrics
         ' applies the same gate, so the query and the reader never disagree about which columns
         ' exist.
@@ -689,7 +626,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Friend Shared Function ReadWorkspaceMetrics(
-        context As VelratoWorkspaceDashboardContext,
+        context As SilaWorkspaceDashboardContext,
         row As DataRow) As List(Of VelratoWorkspaceMetric)
         Dim snapshot As New VelratoWorkspaceDashboardSnapshot()
         ' Returns an empty list for the same cases in which BuildWorkspaceMetricsQuery returns an
@@ -709,7 +646,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     ''' <summary>
     ''' Supplies the date and search parameters that the common filter references by name.
     ''' </summary>
-    Friend Shared Function WorkspaceMetricParameters(context As VelratoWorkspaceDashboardContext) As IEnumerable(Of SqlParameter)
+    Friend Shared Function WorkspaceMetricParameters(context As SilaWorkspaceDashboardContext) As IEnumerable(Of SqlParameter)
         Return QueryParameters(context)
     End Function
 
@@ -727,7 +664,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Private Shared Function BuildInvoiceTrendQuery(
-        context As VelratoWorkspaceDashboardContext, commonFilter As String,
+        context As SilaWorkspaceDashboardContext, commonFilter As String,
         approvedPredicate As String, trendValue As String) As String
         ' Book, payment and primary-account analyses have their own query shapes. Only the date,
         ' hour, weekday and status groupings are built here.
@@ -818,7 +755,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Private Shared Function BuildInvoiceBookTrendQuery(
-        context As VelratoWorkspaceDashboardContext, commonFilter As String,
+        context As SilaWorkspaceDashboardContext, commonFilter As String,
         approvedPredicate As String, trendValue As String) As String
         ' Books with an empty name are grouped under a placeholder label. The drilldown value is
         ' the SheetID as text.
@@ -831,7 +768,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
                " GROUP BY s.SheetID,s.SheetName ORDER BY s.SheetID"
     End Function
 
-    Private Shared Function InvoiceTrendArgumentCaption(context As VelratoWorkspaceDashboardContext) As String
+    Private Shared Function InvoiceTrendArgumentCaption(context As SilaWorkspaceDashboardContext) As String
         If context Is Nothing Then
             Return "تاريخ المستند"
         End If
@@ -866,7 +803,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
         End Select
     End Function
 
-    Private Shared Function InvoiceTrendValueCaption(context As VelratoWorkspaceDashboardContext) As String
+    Private Shared Function InvoiceTrendValueCaption(context As SilaWorkspaceDashboardContext) As String
         If context Is Nothing OrElse Not context.CanViewAmounts Then
             Return "عدد المستندات"
         End If
@@ -882,7 +819,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Private Shared Function BuildInvoicePaymentTrendQuery(
-        context As VelratoWorkspaceDashboardContext, commonFilter As String,
+        context As SilaWorkspaceDashboardContext, commonFilter As String,
         approvedPredicate As String) As String
         ' Without amount permission, the chart value falls back to the number of payment rows.
         Dim valueExpression As String = If(context.CanViewAmounts,
@@ -913,7 +850,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Private Shared Function BuildInvoiceAccountTrendQuery(
-        context As VelratoWorkspaceDashboardContext, commonFilter As String,
+        context As SilaWorkspaceDashboardContext, commonFilter As String,
         approvedPredicate As String, trendValue As String) As String
         ' Documents without an account fall into one "no account" bucket whose drilldown value is
         ' that TreeID, typically 0.
@@ -928,7 +865,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Private Shared Function BuildPaymentMethodsQuery(
-        context As VelratoWorkspaceDashboardContext, commonFilter As String,
+        context As SilaWorkspaceDashboardContext, commonFilter As String,
         approvedPredicate As String) As String
         ' The leading comma lets this column slot in after DocumentCount, or vanish when amounts
         ' are hidden.
@@ -985,7 +922,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
         End Select
     End Function
 
-    Private Shared Function InvoiceTrendTitle(context As VelratoWorkspaceDashboardContext) As String
+    Private Shared Function InvoiceTrendTitle(context As SilaWorkspaceDashboardContext) As String
         Dim modeText = If(context.Mode = VelratoWorkspaceDashboardMode.Purchases,
                           "المشتريات", "المبيعات")
         Dim valueText = If(context.CanViewAmounts, "قيمة ", "عدد ")
@@ -1014,7 +951,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     ''' as parameters.
     ''' </summary>
     Private Shared Function BuildCommonFilter(
-        context As VelratoWorkspaceDashboardContext,
+        context As SilaWorkspaceDashboardContext,
         invoiceAlias As String,
         sheetAlias As String,
         Optional fromParameter As String = "@WorkspaceFromDate",
@@ -1038,7 +975,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Private Shared Function BuildDrilldownFilter(
-        context As VelratoWorkspaceDashboardContext,
+        context As SilaWorkspaceDashboardContext,
         invoiceAlias As String) As String
         If context Is Nothing OrElse String.IsNullOrWhiteSpace(context.DrilldownKey) Then
             Return String.Empty
@@ -1104,8 +1041,8 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Private Shared Function BuildMovementColumns(
-        context As VelratoWorkspaceDashboardContext,
-        Optional showProject As Boolean = False) As List(Of VelratoWorkspaceGridColumnDefinition)
+        context As SilaWorkspaceDashboardContext,
+        Optional showProject As Boolean = False) As List(Of SilaWorkspaceGridColumnDefinition)
         ' A Nothing context yields invoice-style columns with amounts marked NoPermission.
         Dim operational = context IsNot Nothing AndAlso IsOperationalMode(context.Mode)
         Dim sourceAccountCaption As String = "الحساب المرتبط"
@@ -1120,40 +1057,40 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
                                     VelratoWorkspaceMetricAvailability.NoPermission)
         ' Negative indexes mark the hidden key columns that the grid needs for opening a document.
         ' Each FieldName must match a column alias in the movement queries.
-        Dim columns As New List(Of VelratoWorkspaceGridColumnDefinition) From {
-            VelratoWorkspaceGridColumnDefinition.Define("RecordID", "المعرف", "TblFatora.FatoraID", -3, False,
+        Dim columns As New List(Of SilaWorkspaceGridColumnDefinition) From {
+            SilaWorkspaceGridColumnDefinition.Define("RecordID", "المعرف", "TblFatora.FatoraID", -3, False,
                 False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("SheetID", "معرف الدفتر", "TblFatora.DocumentType", -2, False,
+            SilaWorkspaceGridColumnDefinition.Define("SheetID", "معرف الدفتر", "TblFatora.DocumentType", -2, False,
                 False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("BaseDocumentType", "نوع المستند", "TblSheet.DocumentType", -1, False,
+            SilaWorkspaceGridColumnDefinition.Define("BaseDocumentType", "نوع المستند", "TblSheet.DocumentType", -1, False,
                 False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("DocumentNo", "الرقم", "TblFatora.DocumentNo", 0, True,
+            SilaWorkspaceGridColumnDefinition.Define("DocumentNo", "الرقم", "TblFatora.DocumentNo", 0, True,
                 False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("DocumentDate", "التاريخ", "TblFatora.DocumentDate", 1, True,
+            SilaWorkspaceGridColumnDefinition.Define("DocumentDate", "التاريخ", "TblFatora.DocumentDate", 1, True,
                 False, VelratoWorkspaceMetricAvailability.Available, "dd/MM/yyyy", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("SheetName", "الدفتر", "TblSheet.SheetName", 2, True,
+            SilaWorkspaceGridColumnDefinition.Define("SheetName", "الدفتر", "TblSheet.SheetName", 2, True,
                 False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("PrimaryAccountName", sourceAccountCaption, "TblTree.TreeName via TblFatora.TreeID", 3, True,
+            SilaWorkspaceGridColumnDefinition.Define("PrimaryAccountName", sourceAccountCaption, "TblTree.TreeName via TblFatora.TreeID", 3, True,
                 False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("SecondaryAccountName", "الحساب المقابل", "Not applicable to invoice headers", 4, False,
+            SilaWorkspaceGridColumnDefinition.Define("SecondaryAccountName", "الحساب المقابل", "Not applicable to invoice headers", 4, False,
                 False, VelratoWorkspaceMetricAvailability.Available, "", "", False),
-            VelratoWorkspaceGridColumnDefinition.Define("DocumentStatus", "الحالة", "TblFatora.DocumentWait and TblFatora.FatoraType", 7, True,
+            SilaWorkspaceGridColumnDefinition.Define("DocumentStatus", "الحالة", "TblFatora.DocumentWait and TblFatora.FatoraType", 7, True,
                 False, VelratoWorkspaceMetricAvailability.Available, "", "", False)
         }
         ' LineCount and Amount share index 5, since only one of them is added.
         If operational Then
-            columns.Add(VelratoWorkspaceGridColumnDefinition.Define(
+            columns.Add(SilaWorkspaceGridColumnDefinition.Define(
                 "LineCount", "بنود الحركة",
                 "COUNT(TblFatoraHaraka rows where HideRow<>1)",
                 5, True, False, VelratoWorkspaceMetricAvailability.Available, "", "Count", False))
         Else
-            columns.Add(VelratoWorkspaceGridColumnDefinition.Define("Amount", "الصافي", "TblFatora.FatoraAlsafy", 5, True, True, amountAvailability, "N2", "SystemCurrency", False))
+            columns.Add(SilaWorkspaceGridColumnDefinition.Define("Amount", "الصافي", "TblFatora.FatoraAlsafy", 5, True, True, amountAvailability, "N2", "SystemCurrency", False))
             ' The outstanding column is visible only for document types 1 to 4, matching the
             ' metrics.
-            columns.Add(VelratoWorkspaceGridColumnDefinition.Define("SecondaryAmount", "المتبقي", "TblFatora.FatoraAlbaqy", 6, SupportsOutstanding(context), True, amountAvailability, "N2", "SystemCurrency", False))
+            columns.Add(SilaWorkspaceGridColumnDefinition.Define("SecondaryAmount", "المتبقي", "TblFatora.FatoraAlbaqy", 6, SupportsOutstanding(context), True, amountAvailability, "N2", "SystemCurrency", False))
         End If
         If showProject Then
-            columns.Add(VelratoWorkspaceGridColumnDefinition.Define("ProjectName", "المشروع", "TblProject.ProjectName via TblFatora.ProjectID", 8, True, False, VelratoWorkspaceMetricAvailability.Available, "", "", False))
+            columns.Add(SilaWorkspaceGridColumnDefinition.Define("ProjectName", "المشروع", "TblProject.ProjectName via TblFatora.ProjectID", 8, True, False, VelratoWorkspaceMetricAvailability.Available, "", "", False))
         End If
 
         Return columns
@@ -1305,7 +1242,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
                " AND " & columnExpression & "<" & toParameter
     End Function
 
-    Private Shared Function QueryParameters(context As VelratoWorkspaceDashboardContext) As IEnumerable(Of SqlParameter)
+    Private Shared Function QueryParameters(context As SilaWorkspaceDashboardContext) As IEnumerable(Of SqlParameter)
         ' Period dates are inclusive in the UI and exclusive in the query, so the
         ' end bound is moved to the start of the day after ToDate.
         Dim fromDate As Date = context.FromDate.Date
@@ -1450,7 +1387,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Public Shared Async Function LoadAnalyticsAsync(
-        context As VelratoWorkspaceDashboardContext,
+        context As SilaWorkspaceDashboardContext,
         Optional cancellationToken As CancellationToken = Nothing) As Task(Of VelratoWorkspaceDashboardSnapshot)
         Dim snapshot As New VelratoWorkspaceDashboardSnapshot()
         If Not IsSupportedType(context) Then Return snapshot
@@ -1612,7 +1549,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Public Shared Async Function LoadMovementPageAsync(
-        context As VelratoWorkspaceDashboardContext,
+        context As SilaWorkspaceDashboardContext,
         Optional cancellationToken As CancellationToken = Nothing) As Task(Of VelratoWorkspaceMovementPage)
         ' Page index and size are clamped to at least 1. PageIndex is 1-based.
         Dim page As New VelratoWorkspaceMovementPage() With {
@@ -1671,7 +1608,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Private Shared Async Function LoadOperationalMovementPageAsync(
-        context As VelratoWorkspaceDashboardContext,
+        context As SilaWorkspaceDashboardContext,
         cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
         Dim page As New VelratoWorkspaceMovementPage() With {
             .PageIndex = Math.Max(1, context.PageIndex),
@@ -1718,7 +1655,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Private Shared Async Function LoadOperationalAnalyticsAsync(
-        context As VelratoWorkspaceDashboardContext,
+        context As SilaWorkspaceDashboardContext,
         cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot)
         ' Manufacturing uses the work-order analysis only when TblGarmetraAmal.GarmetraAmalState exists.
         ' Otherwise it falls through to the stock-document analysis filtered by the same document
@@ -1788,7 +1725,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
     End Function
 
     Private Shared Async Function LoadManufacturingAnalyticsAsync(
-        context As VelratoWorkspaceDashboardContext,
+        context As SilaWorkspaceDashboardContext,
         cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot)
         Dim commonFilter As String = BuildCommonFilter(context, "f", "s")
         ' A NULL work-order DocumentType counts as 7777. Work orders use their own access filter,
