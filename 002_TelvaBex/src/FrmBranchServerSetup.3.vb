@@ -433,7 +433,7 @@ Partial Public Class FrmBranchServerSetup
         End Try
     End Function
 
-    Private Sub ShowSteps(lines As String())
+    Private Sub ShowSteps(ParamArray lines As String())
         ' This fixes the count at four steps, so the lines passed in, _stepLines and StepNames
         ' must each hold at least four entries.
         For index As Integer = 0 To 3

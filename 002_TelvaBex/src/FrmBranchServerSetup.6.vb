@@ -28,7 +28,7 @@ Partial Public Class FrmBranchServerSetup
             _report = Await RunAsync("يُفحص هذا الجهاز…",
                                      Function(refresh As Action(Of String))
                                          Return VelratoBranchServerMachine.Evaluate(
-                                             BranchMachineSetups.Facts(server), 0)
+                                             VelratoBranchServerMachine.ReadFacts(server), 0, 0, 0)
                                      End Function)
         End If
 

@@ -183,7 +183,7 @@ Partial Public Class FrmBranchServerSetup
             machine.LastRefreshUtc = referenceDate
             machine.RememberedIdentity = SilaBranchStartupIdentity.CaptureCurrent(companyDatabase)
             Dim seedConn = SilaBranchSeedService.DatabaseConnection(cloudServer, machine.Database)
-            Dim jg = Await RunAsync(Of SilaBranchBinding.Judgement)(Nothing, Function(say) SilaBranchBinding.Judge(seedConn, companyDatabase, say))
+            Dim jg = Await RunAsync(Of SilaBranchBinding.Judgement)(Nothing, Function(say) SilaBranchBinding.Judge("setup", companyDatabase, seedConn, SilaBranchSeedService.DatabaseConnection(cloudServer, companyDatabase), Nothing))
             ' The company mark is copied only when the copy was not judged Other and a mark was
             ' read. Otherwise the profile keeps its default.
             If jg IsNot Nothing AndAlso jg.Verdict <> SilaBranchBinding.Verdict.Other AndAlso jg.CopyMark.HasValue Then machine.CompanyMark = jg.CopyMark.Value

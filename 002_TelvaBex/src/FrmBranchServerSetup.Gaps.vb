@@ -7,4 +7,17 @@ Partial Public Class FrmBranchServerSetup
         Public atdz As String
     End Class
 
+    ' The company's visible branches for the picker, and the main branch as the company default
+    ' (0 when none is marked main).
+    Private Shared Function ReadBranchChoices(cs As String) As Tuple(Of List(Of Choice), Long)
+        Dim choices As New List(Of Choice)()
+        Dim main As Long = 0
+        For Each row As DataRow In VelratoBranchService.ReadBranches(cs, False).Rows
+            Dim id = Convert.ToInt64(row("BranchID"))
+            choices.Add(New Choice With {.Id = id, .Key = CStr(row("BranchNo")), .Text = Convert.ToString(row("BranchName"))})
+            If main = 0 AndAlso CBool(row("IsMainBranch")) Then main = id
+        Next
+        Return Tuple.Create(choices, main)
+    End Function
+
 End Class

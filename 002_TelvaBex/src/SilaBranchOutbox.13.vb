@@ -158,7 +158,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     SilaBranchDocPrint.Compute(_cs, family, key,
                         SilaBranchMode.IsSeededKey(family, key)),
                     beforeHash, StringComparison.Ordinal) Then
-                Gone(row, current)
+                Me.Gone(row, current)
                 Return
             End If
             Dim docNumber As String =

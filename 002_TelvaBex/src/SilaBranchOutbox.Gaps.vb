@@ -7,3 +7,29 @@ Partial Public NotInheritable Class SilaBranchOutbox
     End Class
 
 End Class
+
+' Outbox row states under the names the builder, the counts and the ledger use; the numbers are
+' the State constants of SilaBranchOutbox.
+Partial Public NotInheritable Class SilaBranchOutbox
+
+    Friend Enum BranchOutboxState
+        Unjudged = StateChanged
+        Sent = StateSealed
+        RetryExhausted = StateStays
+        Deferred = StateStays
+        Released = StateReleased
+    End Enum
+
+    Friend Enum LedgerState
+        Pending = StateSealed
+        Held = StateStays
+        Done = StateReleased
+    End Enum
+
+    Friend NotInheritable Class SilaBranchOutboxState
+        Public Const Unsent As Integer = StateSealed
+        Public Const Blocked As Integer = StateStays
+        Public Const Settled As Integer = StateReleased
+    End Class
+
+End Class
