@@ -183,7 +183,7 @@ Partial Public Class FrmBranchServerSetup
         ' The runner is taken before the work starts, so the lambda does not read the form.
         Dim asAdministrator = ElevatedRunner
         Dim prepared = Await RunAsync("يُجهَّز هذا الجهاز…",
-            Function(reply As Action(Of String)) VelratoBranchServerMachine.Prepare(asAdministrator, plan, reply))
+            Function(reply As Action(Of String)) VelratoBranchServerMachine.Prepare(plan, asAdministrator))
 
         ' A freshly installed engine becomes the engine of this screen.
         If prepared.Ok AndAlso installerPath <> String.Empty Then

@@ -102,7 +102,7 @@ Partial Public Class FrmBranchServerSetup
 
         Dim plan = Await RunAsync(Of List(Of VelratoBranchResetItem))("يُفحص ما على هذا الجهاز…",
             Function(report)
-                Return SilaBranchReset.PlanItems(opts)
+                Return SilaBranchReset.Inventory(opts)
             End Function)
         ' With an empty plan, no confirmation is asked and nothing is backed up.
         If plan.Count = 0 Then

@@ -265,9 +265,9 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim fromPrior As Boolean
             Dim orderId As Long
             Dim versionRef As String
-            Dim cardState As WorkOrderSentState
+            Dim cardState As WorkOrderState
             Dim master As DataRow
-            Dim heldNow As WorkOrderSentState
+            Dim heldNow As WorkOrderState
             Dim orderNo As String
             Dim requestOf As Func(Of String, String, Date, String)
 

@@ -31,7 +31,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
         Dim notReady = Function(line As String) New VelratoOrderPricingResult() With {.Message = line}
         Dim applyPricing = If(pricing, New Func(Of SqlConnection, SqlTransaction, VelratoOrderPricingResult)(
             Function(pricingConnection As SqlConnection, pricingTransaction As SqlTransaction) _
-                SilaOrderPricingOutbox.ApplyOrderPricingLine(pricingConnection, pricingTransaction,
+                VelratoOrderPricingService.PriceOrder(pricingConnection, pricingTransaction,
                                                              orderSheet, orderId, prices, actor)))
         ' Pricing at the branch needs both the capture and the card table; without either, the
         ' order can only be priced while connected.

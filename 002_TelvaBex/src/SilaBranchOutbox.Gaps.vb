@@ -12,6 +12,9 @@ End Class
 ' the State constants of SilaBranchOutbox.
 Partial Public NotInheritable Class SilaBranchOutbox
 
+    ' An order-state row whose invoice is gone, waiting or already at the sent state stays with this reason.
+    Public Const ReasonOrderReady As String = "ORDER_READY"
+
     Friend Enum BranchOutboxState
         Unjudged = StateChanged
         Sent = StateSealed

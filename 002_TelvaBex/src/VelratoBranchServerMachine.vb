@@ -8,7 +8,7 @@ Imports Microsoft.Win32
 Imports System.Data.SqlClient
 
 ''' <summary> خوادم الفرع - فحص جهاز المحل وتجهيزه ليكون خادم الفرع </summary>
-Public NotInheritable Class VelratoBranchServerMachine
+Partial Public NotInheritable Class VelratoBranchServerMachine
 
     ''' <summary> اسم نسخة SQL Express التي نجهّزها لخادم الفرع </summary>
     Public Const DefaultInstanceName As String = "SILABRANCH"
