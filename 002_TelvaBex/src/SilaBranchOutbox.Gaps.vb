@@ -7,3 +7,32 @@ Partial Public NotInheritable Class SilaBranchOutbox
     End Class
 
 End Class
+
+' Outbox row states under the names the builder, the counts and the ledger use; the numbers are
+' the State constants of SilaBranchOutbox.
+Partial Public NotInheritable Class SilaBranchOutbox
+
+    ' An order-state row whose invoice is gone, waiting or already at the sent state stays with this reason.
+    Public Const ReasonOrderReady As String = "ORDER_READY"
+
+    Friend Enum BranchOutboxState
+        Unjudged = StateChanged
+        Sent = StateSealed
+        RetryExhausted = StateStays
+        Deferred = StateStays
+        Released = StateReleased
+    End Enum
+
+    Friend Enum LedgerState
+        Pending = StateSealed
+        Held = StateStays
+        Done = StateReleased
+    End Enum
+
+    Friend NotInheritable Class SilaBranchOutboxState
+        Public Const Unsent As Integer = StateSealed
+        Public Const Blocked As Integer = StateStays
+        Public Const Settled As Integer = StateReleased
+    End Class
+
+End Class
