@@ -7,7 +7,7 @@ Partial Public Class FrmArchiveCenter
 
     Private Async Function ReloadTreeAsync() As Task
         Dim sources = Await Task.Run(Function() store.GetSources())
-        Dim folders = Await Task.Run(Function() store.GetFolders())
+        Dim folders = Await Task.Run(Function() store.ReadFolders())
         If closed Then Return
         binding = True
         ' Expanded branches are captured before the nodes are cleared and matched back by filter

@@ -64,7 +64,7 @@ Partial Public Class FrmArchiveRecord
             Dim focus As Long = If(currentEntry Is Nothing, 0, currentEntry.IDNumber)
             ' Entries not from the center archive are kept, ahead of the refreshed rows, because
             ' the collect step does not return them.
-            Dim pending = entries.Where(Function(row) Not row.CenterArchive).ToList
+            Dim pending = entries.Where(Function(row) Not row.IsArchiveEntry).ToList
             entries.RaiseListChangedEvents = False : entries.Clear()
             For Each item In pending.Concat(refreshed) : entries.Add(item) : Next
             entries.RaiseListChangedEvents = True : entries.ResetBindings()

@@ -46,7 +46,7 @@ Partial Public Class FrmArchiveRecord
         ' the gate, including on the early Returns.
         Try
             If generation <> thumbnailGeneration OrElse disposedArchive Then Return
-            image = Await Task.Run(Function() SilaArchiveStore.LoadThumbnail(centerStorePath, archiveDatabase, archiveId, row.Entry.FileID,
+            image = Await Task.Run(Function() SilaArchiveStore.LoadThumbnail(centerStorePath, archiveDatabase, archiveId, row.Entry.IDNumber,
                                                                              row.Entry.HasOriginal))
             If image Is Nothing OrElse generation <> thumbnailGeneration OrElse disposedArchive Then Return
 
@@ -89,7 +89,7 @@ Partial Public Class FrmArchiveRecord
     Private Async Function FocusCenterFileAsync() As Task
         If centerReference Is Nothing OrElse centerReference.FileID <= 0 Then Return
         Dim centerEntry = entries.FirstOrDefault(Function(entry) archiveId > 0 AndAlso
-                                                 entry.ArchiveId = archiveId AndAlso entry.FileID = centerReference.FileID)
+                                                 entry.ArchiveId = archiveId AndAlso entry.IDNumber = centerReference.FileID)
         FocusArchiveEntry(centerEntry)
         Await PreviewEntryAsync(centerEntry)
     End Function
@@ -98,7 +98,7 @@ Partial Public Class FrmArchiveRecord
         Try
             Dim groupDatabase = Await Task.Run(Function() LoadArchiveGroupsWithRetry(groupRetries))
             groupNames = groupDatabase.AsEnumerable().Select(Function(row) CStr(row("GroupName"))).ToList()
-            Dim entryGroupNames = entries.Select(Function(entry) entry.GroupName).Where(Function(name) Not String.IsNullOrWhiteSpace(name)).Distinct().ToList()
+            Dim entryGroupNames = entries.Select(Function(entry) entry.FileGroup).Where(Function(name) Not String.IsNullOrWhiteSpace(name)).Distinct().ToList()
             If CanWrite() Then
                 Dim legacyInsertFailed = False
                 For Each groupName In entryGroupNames
@@ -132,12 +132,12 @@ Partial Public Class FrmArchiveRecord
             groupsReady = True
         Catch ex As Exception
             groupsReady = False
-            groupNames = entries.Select(Function(entry) entry.GroupName).Where(Function(name) Not String.IsNullOrWhiteSpace(name)).Distinct().ToList()
+            groupNames = entries.Select(Function(entry) entry.FileGroup).Where(Function(name) Not String.IsNullOrWhiteSpace(name)).Distinct().ToList()
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmArchiveRecord.LoadGroupsAsync", "تعذر تجهيز إدارة المجلدات: " & ex.Message)
         End Try
         ' The filter is kept while any group or entry still uses it.
         If Not String.IsNullOrEmpty(currentFilter) AndAlso Not groupNames.Contains(currentFilter) AndAlso
-           Not entries.Any(Function(entry) entry.GroupName = currentFilter) Then currentFilter = Nothing
+           Not entries.Any(Function(entry) entry.FileGroup = currentFilter) Then currentFilter = Nothing
         UpdateChips()
         UpdateDescription()
     End Function

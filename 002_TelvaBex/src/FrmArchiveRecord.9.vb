@@ -61,7 +61,7 @@ Partial Public Class FrmArchiveRecord
         reviewStore = New SilaArchiveReviewStore(archiveStore.ConnectionStringForReview, TempDocumentID, TempDocumentType, MedicalClinicalSql.UserNo(), If(serviceArchiveEnabled, scopedService.MedicalServiceID, Guid.Empty), AddressOf AuthorizeReview, archiveStore.StorageKind)
         If centerStore IsNot Nothing AndAlso ArchiveSourceKey.Length > 0 Then reviewStore.ExplicitSourceKey = ArchiveSourceKey
         Try
-            Await Task.Run(Sub() reviewStore.EnsureReadyAndMigrate())
+            Await Task.Run(Sub() reviewStore.EnsureSchema())
             reviewReady = True
         Catch ex As Exception
             ' reviewReady stays False, so LoadReviewAsync returns at once and saving stays
@@ -113,7 +113,7 @@ Partial Public Class FrmArchiveRecord
         End If
         Try
             Dim notes = Await Task.Run(Function() reviewStore.ReadNotes(requestedFile))
-            Dim events = Await Task.Run(Function() reviewStore.LoadEvents(requestedFile))
+            Dim events = Await Task.Run(Function() reviewStore.ReadEvents(requestedFile))
             ' Both awaits can outlast the request: a newer load, a change of file, or disposal of
             ' the form means these results are stale and must not reach the grids.
             If loadVersion <> noteLoadVersion OrElse requestedFile <> reviewFile OrElse disposedArchive Then Return

@@ -318,7 +318,7 @@ Partial Public Class FrmCrmDeals
     ' إفلات البطاقة على مرحلة أخرى ينقل الفرصة إليها ثم يُعاد تحميل اللوحة.
     Private Sub Board_CardDropped(dealId As Long, version As Byte(), stageId As Long) Handles Board.CardDropped
         SafeRun(Sub()
-                    service.MoveStage(dealId, version, stageId)
+                    service.MoveOpportunity(dealId, version, stageId)
                     Reload()
                 End Sub)
     End Sub
@@ -378,7 +378,7 @@ Partial Public Class FrmCrmDeals
                 moveItem.DropDownItems.Add(CStr(stage("Name")), Nothing, Sub() SafeRun(Sub()
                                                                                            ' This uses the row version read when the menu
                                                                                            ' opened.
-                                                                                           service.MoveStage(CLng(row("ID")), CType(row("RowVersion"), Byte()), stageId)
+                                                                                           service.MoveOpportunity(CLng(row("ID")), CType(row("RowVersion"), Byte()), stageId)
                                                                                            Reload()
                                                                                        End Sub))
             Next

@@ -305,7 +305,7 @@ Partial Public Class FrmCrmToday
         StatusLabel.Text = "يُجهّز خط السير..."
         Task.Run(Sub()
             Try
-                Dim dayData = service.RouteVisits(requestedDay, userNo)
+                Dim dayData = service.Route(userNo, requestedDay)
                 ' The team list is fetched only until the lookup has been filled once.
                 Dim teams = If(needsUsers, service.TeamBoard(), Nothing)
                 OnUi(Sub()

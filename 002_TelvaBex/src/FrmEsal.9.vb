@@ -160,7 +160,7 @@ Partial Public Class FrmEsal
         ' this same operation.
         _receiptFastSaveStatusOperation = SaveStatus.BeginOperation()
         FastSaveGate.Run(
-        Function() VelratoReceiptFastSave.Execute(request),
+        Function() VelratoReceiptFastSave.Commit(request),
         Sub(result) CompleteFastSave(result, EsalInfo),
         Nothing,
         "لم يتم حفظ السجل")

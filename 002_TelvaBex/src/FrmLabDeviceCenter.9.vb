@@ -55,7 +55,7 @@ Partial Public Class FrmLabDeviceCenter
         Dim user = Me.CurrentUser
         Dim instrumentId As Integer = Me.InstrumentID
         SetStatus("جارٍ تحضير الربط التلقائي…", False)
-        Dim plan = Await Task.Run(Function() LabHematologyMapper.PlanAutoMap(connectionString, deviceTemplateId, instrumentId, user))
+        Dim plan = Await Task.Run(Function() LabDeviceConfigurationService.PlanAutoMap(connectionString, user, instrumentId, deviceTemplateId))
 
         ' The form may have closed while the plan was built, so it is checked before touching
         ' controls.
@@ -79,8 +79,8 @@ Partial Public Class FrmLabDeviceCenter
             MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
         If confirm <> DialogResult.Yes Then Exit Function
 
-        Dim applied = Await RunWriteResultAsync(Function() LabHematologyMapper.ApplyAutoMap(
-                                                                connectionString, deviceTemplateId, instrumentId, plan, user))
+        Dim applied = Await RunWriteResultAsync(Function() LabDeviceConfigurationService.ApplyAutoMap(
+                                                                connectionString, user, instrumentId, deviceTemplateId))
         ' Stops if the form has closed, or if StillSameInstrument rejects the instrument captured
         ' at the start, so a different instrument's list is not reloaded.
         If Not IsLive() OrElse Not StillSameInstrument(instrumentId, applied.Summary()) Then Exit Function
@@ -99,7 +99,7 @@ Partial Public Class FrmLabDeviceCenter
         Dim instrumentId As Integer = Me.InstrumentID
         Dim famTitle = LabAnalyzerFamily.Title(family)
         SetStatus("جارٍ تحضير الربط التلقائي لجهاز " & famTitle & "…", False)
-        Dim plan = Await Task.Run(Function() LabChemistryMapper.PlanAutoMap(connectionString, CChemFamily(), user))
+        Dim plan = Await Task.Run(Function() LabDeviceConfigurationService.PlanChemistryAutoMap(connectionString, user, instrumentId))
 
         If Not IsLive() Then Exit Function
         If plan.Lines.Count = 0 Then
@@ -121,7 +121,7 @@ Partial Public Class FrmLabDeviceCenter
                                           MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
         If confirm <> DialogResult.Yes Then Exit Function
 
-        Dim applied = Await RunWriteResultAsync(Function() LabChemistryMapper.ApplyAutoMap(connectionString, CChemFamily(), plan, user))
+        Dim applied = Await RunWriteResultAsync(Function() LabDeviceConfigurationService.ApplyChemistryAutoMap(connectionString, user, instrumentId))
         If Not IsLive() OrElse Not StillSameInstrument(instrumentId, applied.Summary()) Then Exit Function
 
         Await LoadCodesAsync(False, False)

@@ -164,7 +164,7 @@ Partial Public Class FrmScanner
         ' only the files the reference allows.
         If centerStore Is Nothing Then Return rows
         Dim allowed = centerStore.AllowedRecordFiles(centerReference)
-        Return rows.Where(Function(file) allowed.Contains(file.FileID)).ToList()
+        Return rows.Where(Function(file) allowed.Contains(file.IDNumber)).ToList()
     End Function
 
     Private Sub ApplyPhoneUploadAvailability(write As Boolean)

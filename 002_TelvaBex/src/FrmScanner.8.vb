@@ -27,7 +27,7 @@ Partial Public Class FrmScanner
 
     Private Async Function FocusCenterFileAsync() As Task
         If centerReference Is Nothing OrElse centerReference.FileID <= 0 Then Return
-        Dim entry = entries.FirstOrDefault(Function(value) value.FileID = centerReference.FileID)
+        Dim entry = entries.FirstOrDefault(Function(value) value.IDNumber = centerReference.FileID)
         FocusArchiveEntry(entry)
         Await PreviewAsync(entry)
     End Function
@@ -77,7 +77,7 @@ Partial Public Class FrmScanner
             ' A folder change while waiting on the gate bumps folderGeneration, so the stale
             ' result is dropped. The Finally block still releases the gate on this early Return.
             If generation <> folderGeneration OrElse disposedArchive Then Return
-            image = Await Task.Run(Function() ReadResizedArchiveImage(item.Entry.StoragePath, SilaArchiveThumbnails.ThumbnailSize, SilaArchiveThumbnails.ThumbnailSize))
+            image = Await Task.Run(Function() ReadResizedArchiveImage(item.Entry.LocalPath, SilaArchiveThumbnails.ThumbnailSize, SilaArchiveThumbnails.ThumbnailSize))
             If image IsNot Nothing AndAlso generation = folderGeneration AndAlso Not disposedArchive Then
                 ' Shared file-type icons are reused across items and must not be disposed here.
                 If Not folderTypeImages.Values.Contains(item.Thumbnail) Then item.Thumbnail.Dispose()

@@ -23,7 +23,7 @@ Partial Public Class FrmScanner
                                                  archiveStore.StorageKind)
         If centerStore IsNot Nothing AndAlso ArchiveSourceKey.Length > 0 Then reviewStore.ExplicitSourceKey = ArchiveSourceKey
         Try
-            Await Task.Run(Sub() reviewStore.EnsureCore())
+            Await Task.Run(Sub() reviewStore.EnsureSchema())
             reviewReady = True
         Catch ex As Exception
             ' With reviewReady False, the load and save handlers exit at once, so the panel only
@@ -79,7 +79,7 @@ Partial Public Class FrmScanner
         Try
             ' AndAlso binds tighter than OrElse, so this is True when there is no entry, or when
             ' the entry can neither correct nor reply and the service archive is off.
-            Dim notes As DataTable = Await Task.Run(Function() reviewStore.Notes(selectedFile, currentEntry Is Nothing OrElse Not currentEntry.CanCorrect AndAlso Not currentEntry.CanReply AndAlso Not serviceArchiveEnabled))
+            Dim notes As DataTable = Await Task.Run(Function() reviewStore.ReadNotes(selectedFile, currentEntry Is Nothing OrElse Not currentEntry.CanCorrect AndAlso Not currentEntry.CanReply AndAlso Not serviceArchiveEnabled))
             Dim events As DataTable = Await Task.Run(Function() reviewStore.CorrectionAuditEvents(selectedFile))
             ' A newer load or a file switch during the awaits makes this result stale, so it is
             ' dropped; disposedArchive keeps a late result off a closed form.

@@ -1,4 +1,4 @@
-Public NotInheritable Class SilaArchiveEntry
+Partial Public NotInheritable Class SilaArchiveEntry
     Public Property IDNumber As Long
     Public Property AttemptedID As Long
     Public Property FileName As String
