@@ -6,7 +6,7 @@ Partial Public Class FrmArchiveCenter
     Inherits DevExpress.XtraEditors.XtraForm
 
     Private Async Function ReloadTreeAsync() As Task
-        Dim sources = Await Task.Run(Function() store.GetSources())
+        Dim sources = Await Task.Run(Function() store.ReadBranches())
         Dim folders = Await Task.Run(Function() store.ReadFolders())
         If closed Then Return
         binding = True
@@ -74,7 +74,7 @@ Partial Public Class FrmArchiveCenter
         If parentFilter Is Nothing OrElse parentFilter.Source = "general" Then branchLoading.Remove(parent) : Return
         Try
             Dim filter As New VelratoArchiveSearchRequest() With {.Source = parentFilter.Source, .SheetID = parentFilter.SheetID, .DocumentID = parentFilter.DocumentID, .Page = page}
-            Dim rows = Await Task.Run(Function() store.GetNodes(filter))
+            Dim rows = Await Task.Run(Function() store.ReadBranches(filter))
             ' A reload during the fetch can replace the parent node, so the result is dropped if
             ' the parent is gone.
             If closed OrElse Not NavigationTree.GetNodeList().Contains(parent) Then Return

@@ -125,7 +125,7 @@ Partial Public Class FrmArchiveCenter
         Try
             ShowEmptyPreview("جارٍ فتح المعاينة…")
             ' An empty RevisionID reads the current file with no revision argument.
-            Await Preview.ShowAsync(New SilaArchivePreviewRequest With {.FileName = file.FileName, .Caption = If(file.RevisionID <> Guid.Empty, "إصدار " & file.VersionNumber.ToString(), ""), .Materialize = Function() store.FileForReading(file, If(file.RevisionID = Guid.Empty, Nothing, file.RevisionID))})
+            Await Preview.ShowAsync(New SilaArchivePreviewRequest With {.FileName = file.FileName, .Caption = If(file.RevisionID <> Guid.Empty, "إصدار " & file.VersionNumber.ToString(), ""), .Materialize = Function() store.Materialize(file, staging)})
             ' The preview is discarded if a newer search or preview began while it was loading.
             If closed OrElse generation <> requestGeneration OrElse previewToken <> previewGeneration Then Return
             ContentSplit.Panel1Collapsed = False

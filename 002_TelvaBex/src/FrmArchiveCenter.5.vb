@@ -13,7 +13,7 @@ Partial Public Class FrmArchiveCenter
         ' This acts only when exactly one file is selected.
         If selected.Count <> 1 Then Return
         Try
-            Dim localPath = Await Task.Run(Function() store.GetLocalFilePath(selected(0)))
+            Dim localPath = Await Task.Run(Function() store.Materialize(selected(0), staging))
             Process.Start(New ProcessStartInfo(localPath) With {.UseShellExecute = True})
         Catch ex As Exception
             ErrorMessage(ex)
@@ -39,7 +39,7 @@ Partial Public Class FrmArchiveCenter
             ' A blank title cancels the edit. A blank description is accepted.
             If String.IsNullOrWhiteSpace(title) Then Return
             Dim description = XtraInputBox.Show(Me, "وصف اختياري", "بيانات الملف", selected(0).Description)
-            Await Task.Run(Sub() store.UpdateMetadata(selected(0).Identity, title, description))
+            Await Task.Run(Sub() store.SaveMetadata(selected(0), title, description))
             Await SearchAsync()
         Catch ex As Exception
             ErrorMessage(ex)
@@ -63,7 +63,7 @@ Partial Public Class FrmArchiveCenter
                     End Using
                 End If
                 For Each item In selected
-                    Dim localPath = Await Task.Run(Function() store.GetLocalFilePath(item))
+                    Dim localPath = Await Task.Run(Function() store.Materialize(item, staging))
                     If sender Is ExportFiles Then
                         Dim destination = Path.Combine(targetDirectory, Path.GetFileName(localPath))
                         ' On a name clash the copy gets the file ID and six random hex digits,

@@ -127,7 +127,7 @@ Partial Public Class FrmArchiveRecord
             Dim extension = entry.FileType.ToLowerInvariant()
             If Not {".jpg", ".jpeg", ".png", ".bmp", ".tif", ".tiff", ".pdf"}.Contains(extension) Then _
                 Throw New NotSupportedException("التحرير متاح للصور وPDF. يمكنك فتح هذا الملف خارجيًا.")
-            Dim revisionTable = Await Task.Run(Function() RevisionRows(entry.IDNumber))
+            Dim revisionTable = Await Task.Run(Function() reviewStore.ReadRevisions(entry.IDNumber))
             Dim base = ""
             ResolveRevision(entry, RevisionChoice(entry, revisionTable), revisionTable, base)
             Dim baseFile = Await Task.Run(Function() Bytes(entry))

@@ -35,7 +35,7 @@ Partial Public Class FrmArchiveRecord
                     If serviceArchiveEnabled AndAlso New FileInfo(file).Length > 20971520L Then Throw New IOException("حد مرفقات الخدمة المستوردة 20 ميجابايت.")
                     ' Staging runs off the UI thread. The entry lists are only changed after the
                     ' Await returns to the form's context.
-                    Dim entry = Await Task.Run(Function() staging.StageFile(file, groups))
+                    Dim entry = Await Task.Run(Function() staging.Capture(file, groups))
                     entries.Add(entry)
                     added.Add(entry)
                 Catch ex As Exception

@@ -265,7 +265,7 @@ Partial Public Class FrmRoom
         Dim FickID = OBJ.ToDec(ItemID.Text)
         ' Without a loaded room, no archive opens.
         If FickID = 0 Then Exit Sub
-        VelratoArchiveLauncher.Open(Me, OBJ.ToDec(88888888), FickID, "بيانات صنـف", "room", False, "إضـافـة مـسـتند | " & ItemName.Text)
+        SilaArchiveLauncher.Open(Me, OBJ.ToDec(88888888), FickID, "بيانات صنـف", "room", False, "إضـافـة مـسـتند | " & ItemName.Text)
     End Sub
     '#########################################################################################################
     Private Sub ItemGroup_ButtonClick(sender As System.Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles ItemGroup.ButtonClick

@@ -19,7 +19,7 @@ Partial Public Class FrmScanner
             noteBusy = True
             For Each pendingNote In noteDrafts.ToList()
                 Dim note = pendingNote
-                Await Task.Run(Sub() note.Value.Save())
+                Await Task.Run(Sub() SaveNote(note.Key, note.Value))
                 ' A note draft is removed only after its save succeeds. Failed drafts survive the
                 ' error path.
                 noteDrafts.Remove(note.Key)
@@ -54,7 +54,7 @@ Partial Public Class FrmScanner
             End If
             Dim extension = original.FileType.ToLowerInvariant()
             If Not {".jpg", ".jpeg", ".png", ".bmp", ".tif", ".tiff", ".pdf"}.Contains(extension) Then Throw New NotSupportedException("التحرير متاح للصور وPDF. يمكنك فتح هذا الملف خارجيًا.")
-            Dim revisions As DataTable = Await Task.Run(Function() archiveStore.ReviewRevisions(original.IDNumber))
+            Dim revisions As DataTable = Await Task.Run(Function() reviewStore.ReadRevisions(original.IDNumber))
             Dim note As String = ""
             ResolveRevision(original, RevisionChoice(original, revisions), revisions, note)
             Dim sourceCopy As String = Await Task.Run(Function() archiveStore.StagePreview(original.IDNumber))
@@ -114,7 +114,7 @@ Partial Public Class FrmScanner
         ' The conflict is handled here and not in the Catch block because VB does not allow Await
         ' inside Catch. The draft stays in pendingRevisions.
         If conflict Then
-            Dim latest As DataTable = Await Task.Run(Function() archiveStore.ReviewRevisions(original.IDNumber))
+            Dim latest As DataTable = Await Task.Run(Function() reviewStore.ReadRevisions(original.IDNumber))
             If XtraMessageBox.Show("حُفظ إصدار أحدث. مسودتك باقية. هل تريد جعل مسودتك إصدارًا جديدًا بعد الإصدار الأحدث؟ يمكنك اختيار لا لمراجعة المقارنة أولًا.", "تعارض الإصدارات", MessageBoxButtons.YesNo) = DialogResult.Yes Then
                 ' Rebasing onto the newest revision with a new request ID does not save anything.
                 ' The user presses Edit again to retry.

@@ -10,7 +10,7 @@ Partial Public Class FrmScanner
         ' picks another one meanwhile.
         Dim entry = currentEntry
         Try
-            Dim revisions = Await Task.Run(Function() GetArchiveRevisions(entry.IDNumber))
+            Dim revisions = Await Task.Run(Function() reviewStore.ReadRevisions(entry.IDNumber))
             ' With no revision rows the parent is Guid.Empty. Otherwise it is the first row's
             ' RevisionID.
             Dim originalRevision = If(revisions.Rows.Count = 0, Guid.Empty, CType(revisions.Rows(0)("RevisionID"), Guid))

@@ -117,7 +117,7 @@ Partial Public Class FrmScanner
             If version <> previewVersion OrElse disposedArchive Then
                 Exit Function
             End If
-            Dim path = Await Task.Run(Function() archive.Materialize(entry))
+            Dim path = Await Task.Run(Function() Materialize(entry))
             If version <> previewVersion OrElse disposedArchive Then
                 Exit Function
             End If

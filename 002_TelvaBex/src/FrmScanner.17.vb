@@ -31,7 +31,7 @@ Partial Public Class FrmScanner
     Private Async Function MaterializeAsync(entry As SilaArchiveEntry) As Task(Of String)
         Await previewGate.WaitAsync()
         Try
-            Return Await Task.Run(Function() archiveStore.Materialize(entry))
+            Return Await Task.Run(Function() Materialize(entry))
         Finally
             previewGate.Release()
         End Try

@@ -113,11 +113,11 @@ Partial Public Class FrmScanner
             Await Task.Run(Sub()
                                Select Case noteOperation
                                    Case "Edit"
-                                       reviewStore.CorrectNote(noteIdentity, body, noteSequence)
+                                       reviewStore.SaveNote(selectedFile, noteRequest, noteIdentity, noteReplyId, "Edit", body, noteSequence)
                                    Case "Hide"
-                                       reviewStore.HideNote(noteIdentity, body, noteSequence)
+                                       reviewStore.SaveNote(selectedFile, noteRequest, noteIdentity, noteReplyId, "Hide", body, noteSequence)
                                    Case Else
-                                       reviewStore.AddNote(selectedFile, body, noteReplyId)
+                                       reviewStore.SaveNote(selectedFile, noteRequest, noteIdentity, noteReplyId, "Add", body, noteSequence)
                                End Select
                            End Sub)
             NoteInput.Text = ""

@@ -79,7 +79,7 @@ Partial Public Class FrmTree
         Dim BID As Object = OBJ.ToDec(TreeID.Text)
         ' No archive is opened for account id 0.
         If BID = 0 Then Exit Sub
-        VelratoArchiveLauncher.Open(Me, OBJ.ToDec(7777777), BID, "بيانات حسـاب", "", False, "إضـافـة مـسـتند | " & TreeName.Text)
+        SilaArchiveLauncher.Open(Me, OBJ.ToDec(7777777), BID, "بيانات حسـاب", "", False, "إضـافـة مـسـتند | " & TreeName.Text)
     End Sub
     Private Sub CarColor_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles CarMoreInfo.ButtonClick, CarYearMade.ButtonClick, CarColor.ButtonClick, CarCountry.ButtonClick, CarName.ButtonClick, ItemGearBox.ButtonClick
         ' MarkDeleteButtonClick pairs with ConsumeDeleteButtonClick at the top of CarColor_Click,

@@ -1,7 +1,7 @@
 Imports System.Collections.Generic
 Imports System.Data
 Imports System.Data.SqlClient
-Public NotInheritable Class VelratoArchiveGroups
+Partial Public NotInheritable Class VelratoArchiveGroups
     Private Const GroupScope As String = "DocumentID=@doc AND DocumentType=@kind AND MedicalServiceID=@service"
     ''' <summary>
     ''' Null, blank and the placeholder literal all mean "no group", stored as "".

@@ -1,0 +1,16 @@
+Partial Public Class FrmArchiveRecord
+    ''' <summary>
+    ''' Saves the note being written on file with the form's current note action (add, reply,
+    ''' correct or hide), its request and note identities and the sequence it was read at.
+    ''' </summary>
+    Private Sub SaveNote(file As Long, body As String)
+        reviewStore.SaveNote(file, noteRequest, noteIdentity, noteReplyId, noteOperation, body, noteSequence)
+    End Sub
+
+    ''' <summary>
+    ''' Saves a remembered note draft of file with the action and identities it was kept with.
+    ''' </summary>
+    Private Sub SaveNote(file As Long, draft As ArchiveNoteDraft)
+        reviewStore.SaveNote(file, draft.Request, draft.Identity, draft.Reply, draft.Operation, draft.Body, draft.Sequence)
+    End Sub
+End Class
