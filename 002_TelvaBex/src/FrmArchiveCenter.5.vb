@@ -103,7 +103,7 @@ Partial Public Class FrmArchiveCenter
         ' No is the default button, so pressing Enter does not start preparation.
         If XtraMessageBox.Show(Me, "تجهيز " & selected.Count.ToString() & " ملف للبحث محليًا؟ الحفظ لا يتوقف أثناء التجهيز.", "تجهيز المحتوى", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) <> System.Windows.Forms.DialogResult.Yes Then Return
         Try
-            Await Task.Run(Function() SilaArchiveIndexRuntime.PrepareExisting(store, selected))
+            Await Task.Run(Function() store.RequestIndex(selected))
             SilaArchiveIndexRuntime.Start(store)
             Await SearchAsync()
         Catch ex As Exception
@@ -115,7 +115,7 @@ Partial Public Class FrmArchiveCenter
         ' This skips changes made while binding, so loading the form never calls SetEnabled.
         If binding OrElse store Is Nothing OrElse Not PrepareAuto.Available Then Return
         Try
-            Await Task.Run(Sub() SilaArchiveIndexRuntime.SetEnabled(store, PrepareAuto.Checked))
+            Await Task.Run(Sub() SilaArchivePreparePolicy.Save(store.ConnectionString, PrepareAuto.Checked))
             StatusLabel.Text = If(PrepareAuto.Checked, "التجهيز التلقائي للبحث مفعّل: كل ملف جديد يُجهَّز للبحث دون سؤال.", "التجهيز التلقائي للبحث متوقف: يُسأل المستخدم قبل تجهيز كل دفعة ملفات.")
         Catch ex As Exception
             ErrorMessage(ex)

@@ -40,7 +40,7 @@ Partial Public Class FrmLabDeviceCenter
         SetCodesBusy(True)
         Try
             SetStatus("جارٍ حفظ الأكواد…")
-            Await RunWriteResultAsync(Function() LabAnalyzerCodeServices.SaveDeviceCodeMappings(connText, edits, instrumentKey, actingUser))
+            Await RunWriteResultAsync(Function() LabDeviceConfigurationService.SaveCodeMaps(connText, actingUser, instrumentKey, edits))
             ' The form may have closed during the write; the reload is skipped and the Finally
             ' repeats the same check.
             If Not IsLive() Then Return

@@ -36,8 +36,8 @@ Partial Public Class FrmLabDeviceCenter
 
         Dim preview As DataTable
         Try
-            preview = Await Task.Run(Function() LoadResultPreview(
-                id, connectionStringSnapshot, userSnapshot, showSupersede))
+            preview = Await Task.Run(Function() LabDeviceConfigurationService.ReadMessageResults(
+                connectionStringSnapshot, userSnapshot, id, showSupersede))
 
             ' A newer call bumps detailVersion, so a result that lands after the user moved to
             ' another message, or after the form closed, is dropped here. The leftover loading
@@ -83,7 +83,7 @@ Partial Public Class FrmLabDeviceCenter
         Try
             If full Then
                 Dim fullText As String = Await Task.Run(
-                    Function() LoadMessageRawText(id, connectionStringSnapshot, userSnapshot))
+                    Function() LabDeviceConfigurationService.ReadRawText(connectionStringSnapshot, userSnapshot, id))
                 ' Also checks the focused message, because a newer raw read may never start if the
                 ' raw tab was not showing.
                 If IsLive() AndAlso version = rawVersion AndAlso FocusedId(MessageView) = id Then
@@ -97,8 +97,8 @@ Partial Public Class FrmLabDeviceCenter
                 ' The preview crops server-side, so a huge blob never comes
                 ' down in full just to paint a preview.
                 Dim preview As LabDeviceRawPreview = Await Task.Run(
-                    Function() LoadMessageRawPreview(
-                        id, RawPreviewChars, connectionStringSnapshot, userSnapshot))
+                    Function() LabDeviceConfigurationService.ReadRawTextPreview(
+                        connectionStringSnapshot, userSnapshot, id, RawPreviewChars))
                 If IsLive() AndAlso version = rawVersion AndAlso FocusedId(MessageView) = id Then
                     RawMemo.Text = preview.Text
                     rawMessageId = id
@@ -176,8 +176,8 @@ Partial Public Class FrmLabDeviceCenter
             ' The specimen label is fetched before asking, so the operator confirms against the
             ' specimen itself and not just the typed code. Nothing is linked until they answer
             ' Yes.
-            Dim specimenLabel As String = Await RunWriteResultAsync(Function() DescribeSpecimenForLink(
-                messageId, chosenSnapshot, connectionStringSnapshot, userSnapshot))
+            Dim specimenLabel As String = Await RunWriteResultAsync(Function() LabDeviceIngestService.DescribeLinkTarget(
+                connectionStringSnapshot, userSnapshot, messageId, chosenSnapshot))
             If Not IsLive() Then Return
 
             If XtraMessageBox.Show(Me,
@@ -189,8 +189,8 @@ Partial Public Class FrmLabDeviceCenter
             End If
 
             ' Decrypt, deserialize and re-parse: keep the UI thread free.
-            Dim linkOutcome As String = Await RunWriteResultAsync(Function() LinkMessageToSpecimen(
-                messageId, chosenSnapshot, connectionStringSnapshot, userSnapshot))
+            Dim linkOutcome As String = Await RunWriteResultAsync(Function() LabDeviceIngestService.Restage(
+                connectionStringSnapshot, userSnapshot, messageId, chosenSnapshot))
             Dim resultingStatus As String = linkOutcome
             ' The link has already been written at this point. A closed form only skips the
             ' refresh and the status message.

@@ -20,7 +20,7 @@ Partial Public Class FrmLabDeviceCenter
         BtnReprocess.Enabled = False
         Try
             Dim list = Await Task.Run(Function()
-                                          Return Server.MedicalProcedures.Report_GetRecentUnresultedMessages(
+                                          Return LabDeviceIngestService.ReadReprocessCandidates(
                                               connStr, user, instrumentNumber)
                                       End Function)
             If Not IsLive() Then Return
@@ -56,7 +56,7 @@ Partial Public Class FrmLabDeviceCenter
                 Dim idNumber As Long = ids(i)
                 Try
                     Dim outcome As String = Await RunWriteResultAsync(Function()
-                                                                          Return Server.MedicalProcedures.ReprocessUnresultedMessage(
+                                                                          Return LabDeviceIngestService.Reprocess(
                                                                               connStr, user, idNumber)
                                                                       End Function)
                     ' Any outcome other than "Parsed" or "NoSpecimen" counts as still pending,
@@ -140,7 +140,7 @@ Partial Public Class FrmLabDeviceCenter
             Dim idNumber As Long = Convert.ToInt64(row("IDNumber"), System.Globalization.CultureInfo.InvariantCulture)
 
             BtnIgnoreMessage.Enabled = False
-            Await RunWriteAsync(Sub() Server.MedicalProcedures.IgnoreMessage(connStr, user, idNumber, reason))
+            Await RunWriteAsync(Sub() LabDeviceIngestService.IgnoreMessage(connStr, user, idNumber, reason))
             If Not IsLive() Then Return
             Await LoadInboxAsync(True)
             SetStatus("تم تجاهل الرسالة.", False)

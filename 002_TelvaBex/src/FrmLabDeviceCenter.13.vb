@@ -89,7 +89,7 @@ Partial Public Class FrmLabDeviceCenter
         ' The version is captured so results are dropped if the instrument list was reloaded
         ' meanwhile.
         Dim connection = ConnectionString, caller = CurrentUser, clinicNumber = ClinicID, version = instrumentsVersion
-        Dim data = Await Task.Run(Function() FrmLabDevicesCenter.LoadInstruments(connection, caller, clinicNumber))
+        Dim data = Await Task.Run(Function() LabDeviceConfigurationService.ReadInstruments(connection, caller, clinicNumber))
         If Not IsLive() OrElse version <> instrumentsVersion OrElse instruments Is Nothing Then Exit Function
 
         For Each row As DataRow In data.Rows

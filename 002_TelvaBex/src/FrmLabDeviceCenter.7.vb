@@ -111,14 +111,12 @@ Partial Public Class FrmLabDeviceCenter
         Try
             SetStatus("جارٍ حفظ الاتصال…", isError:=False)
             Await RunWriteAsync(Sub()
-                                    LabDeviceListener.SaveDeviceConnection(connString, userName, selectedInstrumentId,
-                                                                           port, registeredProtocol,
-                                                                           deviceName, listen, deviceIp, charsetId,
-                                                                           Nothing, Nothing, familyKey)
+                                    LabDeviceConfigurationService.SaveConnection(connString, userName, selectedInstrumentId, registeredProtocol, port, deviceName, listen, deviceIp, charsetId)
+                                    LabDeviceConfigurationService.SaveDeviceFamily(connString, userName, selectedInstrumentId, familyKey)
                                 End Sub)
 
             ' Apply the saved connections off the UI thread, then reload the list.
-            Await Task.Run(Sub() LabDeviceListener.ApplyConnectionsForLivePorts(connString))
+            Await Task.Run(Sub() LabDeviceListener.Refresh())
             ' Checked after every Await: the form can be closed while the work runs, and nothing
             ' past this point touches its controls unless IsLive() holds.
             If Not IsLive() Then Exit Sub

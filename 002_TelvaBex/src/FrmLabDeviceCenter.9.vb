@@ -147,7 +147,7 @@ Partial Public Class FrmLabDeviceCenter
             ' twice.
             BtnDeleteCode.Enabled = False
             SetCodesBusy(True)
-            Await RunWriteAsync(Sub() LabCodeRegistry.DeleteCode(connectionString, deviceCodeId, user))
+            Await RunWriteAsync(Sub() LabDeviceConfigurationService.DeleteCodeMap(connectionString, user, deviceCodeId))
             If Not IsLive() Then Exit Sub
 
             codes.Rows.Remove(row)

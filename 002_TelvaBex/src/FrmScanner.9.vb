@@ -80,7 +80,7 @@ Partial Public Class FrmScanner
             ' AndAlso binds tighter than OrElse, so this is True when there is no entry, or when
             ' the entry can neither correct nor reply and the service archive is off.
             Dim notes As DataTable = Await Task.Run(Function() reviewStore.ReadNotes(selectedFile, currentEntry Is Nothing OrElse Not currentEntry.CanCorrect AndAlso Not currentEntry.CanReply AndAlso Not serviceArchiveEnabled))
-            Dim events As DataTable = Await Task.Run(Function() reviewStore.CorrectionAuditEvents(selectedFile))
+            Dim events As DataTable = Await Task.Run(Function() reviewStore.ReadEvents(selectedFile))
             ' A newer load or a file switch during the awaits makes this result stale, so it is
             ' dropped; disposedArchive keeps a late result off a closed form.
             If version <> noteLoadVersion OrElse selectedFile <> reviewFile OrElse disposedArchive Then Exit Function
