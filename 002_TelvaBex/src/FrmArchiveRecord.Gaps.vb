@@ -13,4 +13,19 @@ Partial Public Class FrmArchiveRecord
     Private Sub SaveNote(file As Long, draft As ArchiveNoteDraft)
         reviewStore.SaveNote(file, draft.Request, draft.Identity, draft.Reply, draft.Operation, draft.Body, draft.Sequence)
     End Sub
+
+    ''' <summary>
+    ''' The preview's open-outside button does what the open-outside menu item does for the
+    ''' current file.
+    ''' </summary>
+    Private Sub OpenCurrentExternally(sender As Object, e As EventArgs)
+        ExportClicked(MenuOpenExternal, e)
+    End Sub
+
+    ''' <summary>
+    ''' The preview's export button does what the export menu item does for the current file.
+    ''' </summary>
+    Private Sub ExportCurrentFile(sender As Object, e As EventArgs)
+        ExportClicked(MenuExport, e)
+    End Sub
 End Class

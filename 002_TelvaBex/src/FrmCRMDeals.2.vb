@@ -200,7 +200,7 @@ Partial Public Class FrmCrmDeals
             ' The continuation runs on a pool thread, so the label is updated through BeginInvoke.
             ' A faulted fetch, or a form that is disposed or has no handle, leaves the previous
             ' text in place.
-            Task.Run(Function() service.DealsDue(fromUtc, toUtc)).ContinueWith(Sub(t)
+            Task.Run(Function() service.Report("Due", fromUtc, toUtc)).ContinueWith(Sub(t)
                                                                                    If Not t.IsFaulted AndAlso Not IsDisposed AndAlso IsHandleCreated Then
                                                                                        Dim overdueText = t.Result.AsEnumerable().Count(Function(r) CStr(r("Timing")) = "متأخر").ToString()
                                                                                        ' The handle can be destroyed between the check and
@@ -312,7 +312,7 @@ Partial Public Class FrmCrmDeals
     End Sub
 
     Private Sub Board_CardActivated(row As DataRow) Handles Board.CardActivated
-        SafeRun(Sub() FrmCrmEditor.OpenDeal(Me, service, CLng(row("ID")), CType(row("RowVersion"), Byte())))
+        SafeRun(Sub() EditRecord("Deal", CLng(row("ID"))))
     End Sub
 
     ' إفلات البطاقة على مرحلة أخرى ينقل الفرصة إليها ثم يُعاد تحميل اللوحة.
@@ -326,11 +326,7 @@ Partial Public Class FrmCrmDeals
     ' إضافة فرصة من عمود المرحلة ثم فتح نافذتها.
     Private Sub Board_AddRequested(stageId As Long) Handles Board.AddRequested
         SafeRun(Sub()
-                    ' The reload runs before the editor opens so the new card is already on the
-                    ' board.
-                    Dim dealId = service.DealCreate(stageId)
-                    Reload()
-                    FrmCrmEditor.OpenDeal(Me, service, dealId)
+                    NewRecord("Deal", stageId)
                 End Sub)
     End Sub
 

@@ -88,7 +88,7 @@ Partial Public Class FrmCrmToday
         Task.Run(Sub()
                      Try
                          ' Runs on a pool thread. Only the OnUi callbacks may touch controls.
-                         Dim ds = service.Today()
+                         Dim ds = SilaCrmCustomerFileData.TodayData(service)
                          OnUi(Sub() ApplyData(ds))
                      Catch ex As Exception
                          OnUi(Sub()
