@@ -24,11 +24,11 @@ Partial Public Class FrmScanner
             fileNodes.Clear()
             archiveNode = GroupList.AppendNode(New Object() {"الأرشيف  (" & entries.Count.ToString() & ")"}, Nothing)
             archiveNode.SelectImageIndex = 0
-            Dim defaultNode = GroupList.AppendNode(New Object() {("بدون مجلد  (" & entries.Count(Function(x) VelratoArchiveGroups.Normalize(x.FileGroup) = "").ToString() & ")")}, archiveNode)
+            Dim defaultNode = GroupList.AppendNode(New Object() {("بدون مجلد  (" & entries.Where(Function(x) VelratoArchiveGroups.Normalize(x.FileGroup) = "").Count().ToString() & ")")}, archiveNode)
             defaultNode.Tag = ""
             defaultNode.SelectImageIndex = 0
             Dim names = groupNames.Union(entries.Select(Function(x) VelratoArchiveGroups.Normalize(x.FileGroup)).Where(Function(x) x.Length > 0)).ToList()
-            For Each name In names
+            For Each name As String In names
                 AppendGroupNode(name, names, New HashSet(Of String)())
             Next
             ' Entries with an IDNumber of 0 come first, then newest SavedAt, then highest
@@ -198,7 +198,7 @@ Partial Public Class FrmScanner
         End If
         ' For parent "A" and name "A / B", the row shows "B"; 3 is the length of " / ".
         Dim shortName = If(Not String.IsNullOrEmpty(parent) AndAlso name.StartsWith(parent & " / ", StringComparison.Ordinal), name.Substring(parent.Length + 3), name)
-        Dim node = GroupList.AppendNode(New Object() {shortName & "  (" & entries.Count(Function(x) VelratoArchiveGroups.Normalize(x.FileGroup) = name).ToString() & ")"}, parentNode)
+        Dim node = GroupList.AppendNode(New Object() {shortName & "  (" & entries.Where(Function(x) VelratoArchiveGroups.Normalize(x.FileGroup) = name).Count().ToString() & ")"}, parentNode)
         node.Tag = name
         node.SelectImageIndex = 0
         node.StateImageIndex = -1

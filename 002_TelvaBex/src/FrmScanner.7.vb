@@ -373,7 +373,7 @@ Partial Public Class FrmScanner
         If DocumentImage IsNot Nothing Then ClearPreview()
         If staging IsNot Nothing Then staging.Dispose()
         If typeIcons IsNot Nothing Then
-            For Each icon In typeIcons.Values
+            For Each icon As Image In typeIcons.Values
                 icon.Dispose()
             Next
         End If
