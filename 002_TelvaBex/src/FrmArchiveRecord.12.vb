@@ -37,7 +37,7 @@ Partial Public Class FrmArchiveRecord
         ApplyAvailability()
         Dim refreshed As List(Of SilaArchiveEntry)
         Try
-            refreshed = Await Task.Run(AddressOf CollectArchive)
+            refreshed = Await Task.Run(AddressOf ReadEntries)
             If reviewReady Then
                 Try
                     Dim revisions As DataTable = Await Task.Run(AddressOf CollectRevisions)

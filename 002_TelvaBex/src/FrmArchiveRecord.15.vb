@@ -99,15 +99,10 @@ Partial Public Class FrmArchiveRecord
     End Sub
 
     Private Async Function MaterializeAsync(entry As SilaArchiveEntry) As Task(Of String)
-        ' Only one store read runs at a time. Each read opens and disposes its own store on a
-        ' worker thread.
+        ' Only one store read runs at a time, on a worker thread.
         Await previewGate.WaitAsync()
         Try
-            Return Await Task.Run(Function()
-                                      Using previewStore As ISilaArchiveStore = NewStore()
-                                          Return SilaArchiveStaging.ClaimPreview(previewStore.ReadAllBytes(entry.IDNumber), entry.FileName)
-                                      End Using
-                                  End Function)
+            Return Await Task.Run(Function() MaterializeOriginal(entry))
         Finally
             previewGate.Release()
         End Try

@@ -16,7 +16,7 @@ Partial Public Class FrmScanner
         busy = True
         ApplyAvailability()
         Try
-            Dim refreshed = Await Task.Run(Function() VelratoArchive.Entries().ToList())
+            Dim refreshed = Await Task.Run(Function() ReadEntries())
             If reviewReady Then
                 Try
                     Dim revisions As DataTable = Await Task.Run(Function() ZaldaTorDatabase.GetRevisions())
