@@ -13,7 +13,7 @@ Partial Public Class FrmArchiveCenter
         ' This acts only when exactly one file is selected.
         If selected.Count <> 1 Then Return
         Try
-            Dim localPath = Await Task.Run(Function() store.GetLocalFilePath(selected(0)))
+            Dim localPath = Await Task.Run(Function() store.Materialize(selected(0), staging))
             Process.Start(New ProcessStartInfo(localPath) With {.UseShellExecute = True})
         Catch ex As Exception
             ErrorMessage(ex)
@@ -39,7 +39,7 @@ Partial Public Class FrmArchiveCenter
             ' A blank title cancels the edit. A blank description is accepted.
             If String.IsNullOrWhiteSpace(title) Then Return
             Dim description = XtraInputBox.Show(Me, "وصف اختياري", "بيانات الملف", selected(0).Description)
-            Await Task.Run(Sub() store.UpdateMetadata(selected(0).Identity, title, description))
+            Await Task.Run(Sub() store.SaveMetadata(selected(0), title, description))
             Await SearchAsync()
         Catch ex As Exception
             ErrorMessage(ex)
@@ -63,7 +63,7 @@ Partial Public Class FrmArchiveCenter
                     End Using
                 End If
                 For Each item In selected
-                    Dim localPath = Await Task.Run(Function() store.GetLocalFilePath(item))
+                    Dim localPath = Await Task.Run(Function() store.Materialize(item, staging))
                     If sender Is ExportFiles Then
                         Dim destination = Path.Combine(targetDirectory, Path.GetFileName(localPath))
                         ' On a name clash the copy gets the file ID and six random hex digits,
@@ -103,7 +103,7 @@ Partial Public Class FrmArchiveCenter
         ' No is the default button, so pressing Enter does not start preparation.
         If XtraMessageBox.Show(Me, "تجهيز " & selected.Count.ToString() & " ملف للبحث محليًا؟ الحفظ لا يتوقف أثناء التجهيز.", "تجهيز المحتوى", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) <> System.Windows.Forms.DialogResult.Yes Then Return
         Try
-            Await Task.Run(Function() SilaArchiveIndexRuntime.PrepareExisting(store, selected))
+            Await Task.Run(Function() store.RequestIndex(selected))
             SilaArchiveIndexRuntime.Start(store)
             Await SearchAsync()
         Catch ex As Exception
@@ -115,7 +115,7 @@ Partial Public Class FrmArchiveCenter
         ' This skips changes made while binding, so loading the form never calls SetEnabled.
         If binding OrElse store Is Nothing OrElse Not PrepareAuto.Available Then Return
         Try
-            Await Task.Run(Sub() SilaArchiveIndexRuntime.SetEnabled(store, PrepareAuto.Checked))
+            Await Task.Run(Sub() SilaArchivePreparePolicy.Save(store.ConnectionString, PrepareAuto.Checked))
             StatusLabel.Text = If(PrepareAuto.Checked, "التجهيز التلقائي للبحث مفعّل: كل ملف جديد يُجهَّز للبحث دون سؤال.", "التجهيز التلقائي للبحث متوقف: يُسأل المستخدم قبل تجهيز كل دفعة ملفات.")
         Catch ex As Exception
             ErrorMessage(ex)

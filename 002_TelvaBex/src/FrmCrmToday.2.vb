@@ -88,7 +88,7 @@ Partial Public Class FrmCrmToday
         Task.Run(Sub()
                      Try
                          ' Runs on a pool thread. Only the OnUi callbacks may touch controls.
-                         Dim ds = service.Today()
+                         Dim ds = SilaCrmCustomerFileData.TodayData(service)
                          OnUi(Sub() ApplyData(ds))
                      Catch ex As Exception
                          OnUi(Sub()
@@ -305,7 +305,7 @@ Partial Public Class FrmCrmToday
         StatusLabel.Text = "يُجهّز خط السير..."
         Task.Run(Sub()
             Try
-                Dim dayData = service.RouteVisits(requestedDay, userNo)
+                Dim dayData = service.Route(userNo, requestedDay)
                 ' The team list is fetched only until the lookup has been filled once.
                 Dim teams = If(needsUsers, service.TeamBoard(), Nothing)
                 OnUi(Sub()

@@ -1,0 +1,31 @@
+Partial Public Class FrmArchiveRecord
+    ''' <summary>
+    ''' Saves the note being written on file with the form's current note action (add, reply,
+    ''' correct or hide), its request and note identities and the sequence it was read at.
+    ''' </summary>
+    Private Sub SaveNote(file As Long, body As String)
+        reviewStore.SaveNote(file, noteRequest, noteIdentity, noteReplyId, noteOperation, body, noteSequence)
+    End Sub
+
+    ''' <summary>
+    ''' Saves a remembered note draft of file with the action and identities it was kept with.
+    ''' </summary>
+    Private Sub SaveNote(file As Long, draft As ArchiveNoteDraft)
+        reviewStore.SaveNote(file, draft.Request, draft.Identity, draft.Reply, draft.Operation, draft.Body, draft.Sequence)
+    End Sub
+
+    ''' <summary>
+    ''' The preview's open-outside button does what the open-outside menu item does for the
+    ''' current file.
+    ''' </summary>
+    Private Sub OpenCurrentExternally(sender As Object, e As EventArgs)
+        ExportClicked(MenuOpenExternal, e)
+    End Sub
+
+    ''' <summary>
+    ''' The preview's export button does what the export menu item does for the current file.
+    ''' </summary>
+    Private Sub ExportCurrentFile(sender As Object, e As EventArgs)
+        ExportClicked(MenuExport, e)
+    End Sub
+End Class
