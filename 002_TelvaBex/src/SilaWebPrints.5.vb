@@ -4,7 +4,6 @@ Imports DevExpress.XtraRichEdit
 Imports System.Data.SqlClient
 Imports System.Globalization
 Imports System.IO
-Imports System.Text.Encoding
 
 Partial Public NotInheritable Class SilaWebPrints
 

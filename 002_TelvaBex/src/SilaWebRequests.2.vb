@@ -352,9 +352,9 @@ Partial Public NotInheritable Class SilaWebRequests
     ''' Accepts exactly 43 characters from the URL-safe base64 alphabet, with no padding. 43 such
     ''' characters carry 43 × 6 = 258 bits, enough for a 32-byte value.
     ''' </summary>
-    Private Shared ReadOnly AttachmentTokenPattern As New Text.RegularExpressions.Regex(
+    Private Shared ReadOnly AttachmentTokenPattern As New System.Text.RegularExpressions.Regex(
         "^[A-Za-z0-9_-]{43}$",
-        Text.RegularExpressions.RegexOptions.CultureInvariant)
+        System.Text.RegularExpressions.RegexOptions.CultureInvariant)
 
     ' Spreadsheet import profiles and the kinds an import may commit.
     Private Shared ReadOnly ImportProfileKeys() As String = {

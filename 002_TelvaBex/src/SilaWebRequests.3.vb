@@ -208,6 +208,10 @@ Partial Public NotInheritable Class SilaWebRequests
             Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", path & unknown.Name)
     End Sub
 
+    Private Shared Sub Allow(j As JObject, path As String, ParamArray names As String())
+        Allow(j, path, DirectCast(names, IEnumerable(Of String)))
+    End Sub
+
     Friend Shared Function Amount(j As JObject, name As String, field As String,
                                   Optional required As Boolean = True) As Decimal
         Dim token As JToken = j(name)

@@ -268,14 +268,14 @@ Partial Public NotInheritable Class SilaWebRequests
         If desktopDevice Is Nothing Then Return NextRequestSql
         ' The device code is spliced into the SQL text, so only two or three digits are accepted.
         ' Quotes are doubled because the query sits inside N'...'.
-        If Not Text.RegularExpressions.Regex.IsMatch(desktopDevice, "^[0-9]{2,3}$") Then Throw New ArgumentException("device")
+        If Not System.Text.RegularExpressions.Regex.IsMatch(desktopDevice, "^[0-9]{2,3}$") Then Throw New ArgumentException("device")
         ' READPAST lets parallel workers skip locked rows. NOT EXISTS holds back a request while
         ' an earlier-captured one from the same device is pending; ReceivedUtc breaks ties.
         Return "IF COL_LENGTH(N'sila_web.Request',N'Origin') IS NULL SELECT TOP(0) r.* FROM sila_web.Request r ELSE EXEC sys.sp_executesql N'SELECT TOP(1) r.* FROM sila_web.Request r WITH(UPDLOCK,READPAST) WHERE r.State=''pending'' AND r.NextAttemptUtc<=SYSUTCDATETIME() AND r.Origin=''desktop'' AND r.OfflineDevice=''" & desktopDevice & "'' AND NOT EXISTS(SELECT 1 FROM sila_web.Request p WHERE p.OfflineDevice=r.OfflineDevice AND p.State=''pending'' AND p.RequestID<>r.RequestID AND (p.CapturedUtc<r.CapturedUtc OR (p.CapturedUtc=r.CapturedUtc AND p.ReceivedUtc<r.ReceivedUtc))) ORDER BY " & CashierPrioritySql.Replace("'", "''") & ",r.ReceivedUtc'"
     End Function
     Friend Shared Function ProcessNextDesktop(connectionString As String, deviceCode As String, ByRef processedKind As String) As Boolean
         processedKind = ""
-        If Not Text.RegularExpressions.Regex.IsMatch(If(deviceCode, ""), "^[0-9]{2,3}$") Then Throw New ArgumentException("device")
+        If Not System.Text.RegularExpressions.Regex.IsMatch(If(deviceCode, ""), "^[0-9]{2,3}$") Then Throw New ArgumentException("device")
         SilaBackdatedCostReplay.LaneTouched(connectionString)
         Dim v = SilaExecutionUserContext.Current
         Using SilaExecutionUserContext.BeginCompanyServiceScope()

@@ -45,7 +45,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 ' The State='pending' filter turns the update into a no-op if the request was
                 ' already processed.
                 VelratoStoreRepository.Exec(
-                    c,,
+                    c, Nothing,
                     "UPDATE sila_web.Request SET Attempts=Attempts+1,NextAttemptUtc=DATEADD(second,30,SYSUTCDATETIME()) WHERE RequestID=@id AND State='pending'",
                     "@id", request)
                 ' Only the first deferral is audited, so a long retry run leaves one audit row,
@@ -59,7 +59,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If transient AndAlso attempts + 1 < 3 Then
                 Dim d = {5, 30, 120}(Math.Min(2, attempts))
                 VelratoStoreRepository.Exec(
-                    c,,
+                    c, Nothing,
                     "UPDATE sila_web.Request SET Attempts=Attempts+1,NextAttemptUtc=DATEADD(second,@d,SYSUTCDATETIME()) WHERE RequestID=@id AND State='pending'",
                     "@d", d, "@id", request)
                 If attempts = 0 Then _
@@ -67,7 +67,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 Return
             End If
             VelratoStoreRepository.Exec(
-                c,,
+                c, Nothing,
                 "UPDATE sila_web.Request SET State='failed',ErrorCode=@c,ErrorField=@f,Attempts=Attempts+1,ProcessedUtc=SYSUTCDATETIME() WHERE RequestID=@id AND State='pending'",
                 "@c", code.Substring(0, Math.Min(150, code.Length)),
                 "@f", field.Substring(0, Math.Min(ImportMaxDocumentRows, field.Length)),
@@ -84,7 +84,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' update in sp_executesql defers compiling the column name. The State='failed' filter
             ' applies it only if the failing update above took effect.
             VelratoStoreRepository.Exec(
-                c,,
+                c, Nothing,
                 "IF COL_LENGTH(N'sila_web.Request',N'ErrorMessage') IS NOT NULL EXEC sys.sp_executesql N'UPDATE sila_web.Request SET ErrorMessage=@m,ErrorStack=@s WHERE RequestID=@id AND State=''failed''',N'@m nvarchar(1000),@s nvarchar(max),@id uniqueidentifier',@m=@m,@s=@s,@id=@id",
                 "@m", m,
                 "@s", TopFrames(ex),
@@ -103,7 +103,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' Actor comes from the request row, so no audit row is written if the request does not
         ' exist.
         VelratoStoreRepository.Exec(
-            c,,
+            c, Nothing,
             "IF COL_LENGTH(N'sila_web.Audit',N'Detail') IS NULL INSERT sila_web.Audit(Actor,Action,EntityID) SELECT UserNo,@a,CONVERT(nvarchar(100),RequestID) FROM sila_web.Request WHERE RequestID=@id ELSE EXEC sys.sp_executesql N'INSERT sila_web.Audit(Actor,Action,EntityID,Detail) SELECT UserNo,@a,CONVERT(nvarchar(100),RequestID),@d FROM sila_web.Request WHERE RequestID=@id',N'@a nvarchar(60),@d nvarchar(max),@id uniqueidentifier',@a=@a,@d=@d,@id=@id",
             "@a", action, "@d", j.ToString(Newtonsoft.Json.Formatting.None), "@id", request)
     End Sub
@@ -118,11 +118,11 @@ Partial Public NotInheritable Class SilaWebRequests
             If at >= 0 Then m = m.Substring(0, at)
         Next
         ' This masks connection-string values, e.g. "Password='x y';" becomes "Password=***;".
-        m = Text.RegularExpressions.Regex.Replace(m,
+        m = System.Text.RegularExpressions.Regex.Replace(m,
             "(?i)\b(password|pwd|user\s*id|uid|data\s*source|server|initial\s*catalog|" &
             "database|address|addr|network\s*address)\s*=\s*(""[^""]*""|'[^']*'|[^;,\s]*)",
             "$1=***")
-        m = Text.RegularExpressions.Regex.Replace(m, "\s+", " ").Trim()
+        m = System.Text.RegularExpressions.Regex.Replace(m, "\s+", " ").Trim()
         If sql IsNot Nothing Then _
             m = "SQL " & sql.Number.ToString(Globalization.CultureInfo.InvariantCulture) & ": " & m
         ' An empty message falls back to the exception type name, so the stored message is never

@@ -231,7 +231,7 @@ Partial Public NotInheritable Class SilaWebRequests
                         Next
                         Dim newHash As Byte()
                         Using sha = SHA256.Create()
-                            newHash = sha.ComputeHash(Text.Encoding.UTF8.GetBytes(canonical.ToString()))
+                            newHash = sha.ComputeHash(System.Text.Encoding.UTF8.GetBytes(canonical.ToString()))
                         End Using
 
                         Dim oldHashValue As Object = VelratoStoreRepository.Scalar(c, Nothing, "SELECT Hash FROM sila_web.UserCapabilitySync WHERE UserNo=@u", "@u", userNo)
