@@ -80,7 +80,7 @@ Partial Public NotInheritable Class SilaWebPrints
                 AddHandler link.CreateReportHeaderArea, Sub(x, z) ReportHeaderArea(z, title)
                 ' The date is captured once, so every page footer shows the same print time.
                 Dim printDate As Date = Date.Now
-                AddHandler link.CreateMarginalFooterArea, Sub(x, z) ReportFooterArea(z, user.Web.FullName, printDate)
+                AddHandler link.CreateMarginalFooterArea, Sub(x, z) ReportFooterArea(z, user.Name, printDate)
                 link.PaperKind = DevExpress.Drawing.Printing.DXPaperKind.A4
                 ' Any value other than exactly "portrait", including an empty one, prints
                 ' landscape.

@@ -427,6 +427,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
         Dim body As Newtonsoft.Json.Linq.JObject = Parse(CStr(row("Payload")))
         requestUser.ConnectionString = connectionString
+        requestUser.RequestID = DirectCast(row("RequestID"), Guid)
         requestUser.Dims = LoadDimensionContext(c, tx, row)
         Dim action As String = CStr(row("Kind"))
         Dim family As String = ClassificationFamily(action)

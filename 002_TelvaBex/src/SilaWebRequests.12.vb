@@ -54,7 +54,7 @@ Partial Public NotInheritable Class SilaWebRequests
         End If
         Dim level As SilaDocumentClassificationLevel = CType(CByte(number), SilaDocumentClassificationLevel)
         ' A level equal to the user's clearance is allowed; only a higher one is denied.
-        If CByte(level) > CByte(SilaDocumentClassification.Clearance(Function(key As String) user.HasPermission(key))) Then
+        If CByte(level) > CByte(SilaDocumentClassification.Clearance(Function(key As String) user.Can(key))) Then
             Throw New SilaWebRejection("WEB_CLASSIFICATION_DENIED", "document_classification")
         End If
         Return level

@@ -28,7 +28,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
         ' A document may touch the same item/store from several lines. Check the
         ' combined movement against locked balance rows instead of line by line.
-        For Each g In draft.Items.GroupBy(Function(l) New With {Key .Item = l.Itm, Key .Store = store})
+        For Each g In draft.Items.GroupBy(Function(l) New With {Key .Item = l.ItemId, Key .Store = store})
 
             If Convert.ToString(VelratoStoreRepository.Scalar(c, tx, "SELECT ISNULL(ItemType,N'') FROM dbo.TblItem WHERE ItemID=@i", "@i", g.Key.Item)) = "1" Then Continue For
             ' UPDLOCK with HOLDLOCK keeps the balance rows, or the empty range when none exist,
@@ -40,7 +40,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' rejected.
             If melsavel < total Then
 
-                Dim line = draft.Items.FindIndex(Function(l) l.Itm = g.Key.Item And store = g.Key.Store)
+                Dim line = draft.Items.FindIndex(Function(l) l.ItemId = g.Key.Item And store = g.Key.Store)
                 Dim rejection = New SilaWebRejection("WEB_INSUFFICIENT_STOCK", "lines[" & line.ToString(CultureInfo.InvariantCulture) & "].quantity")
                 ' With a review list every shortage is collected; without one the first shortage
                 ' stops the request.

@@ -58,7 +58,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 If item Is Nothing Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "groups")
                 Allow(item, "groups.", "source_group_no", "include", "new_name")
                 Dim source = Id(item, "source_group_no", "groups.source_group_no", True)
-                Dim group = plan.Groups.FirstOrDefault(Function(row) row.GroupNo = source)
+                Dim group = plan.Groups.FirstOrDefault(Function(row) row.SourceGroupNo = source)
                 ' Group numbers that are not in the plan are skipped without error.
                 If group Is Nothing Then Continue For
                 If Supplied(item, "include") Then group.Include = Bool(item, "include", "groups.include")

@@ -266,7 +266,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' Either the general chart permission or the access key of any card kind the account
             ' belongs to is enough.
             If Not user.Can(ChartPermission) AndAlso
-                    Not accountKinds.Any(Function(k) user.Can(k.AccessKey)) Then
+                    Not accountKinds.Any(Function(k) user.Can(k.Permission)) Then
                 Throw New SilaWebRejection("WEB_DOCUMENT_NOT_FOUND", "document_id")
             End If
             record.ArchiveType = AttachmentAccountType

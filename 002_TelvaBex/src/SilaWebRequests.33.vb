@@ -145,7 +145,7 @@ Partial Public NotInheritable Class SilaWebRequests
             quantities(lineID) = Decimal.Round(qty * unitFactor, 3)
         Next
 
-        Dim settings As VelratoOrderWorkflowSettings = VelratoOrderWorkflowSettings.Read(c, tx)
+        Dim settings As SilaOrderWorkflowSettingsSnapshot = VelratoOrderWorkflowSettings.Read(c, tx)
         Dim targets As List(Of VelratoOrderTargetBook) =
           VelratoOrderDocumentFactory.TargetBooks(c, tx, produceKindCode, 0L, Nothing, "").
             Where(Function(t) t.CanCreate).ToList()

@@ -33,7 +33,7 @@ Partial Public NotInheritable Class SilaWebRequests
         End If
         Dim note As String = Text(body, "note", 500, "note")
         Dim sessionId As Long = 0
-        RunAsWebUser(c, tx, user, connectionString, Sub() sessionId = FatoraCountHoldCreate(sheetId, storeId, treeCostId, user.Khazna, note, user.NID, user.UnitID, 0, 1), BatchCountRejectedCode)
+        RunAsWebUser(c, tx, user, connectionString, Sub() sessionId = FatoraCountHoldCreate(sheetId, storeId, treeCostId, user.KhazenaID, note, user.NID, user.UnitID, 0, 1), BatchCountRejectedCode)
         Return New Outcome With {.SheetID = sheetId, .DocumentID = sessionId, .State = "done", .NoSideEffects = True}
     End Function
 

@@ -194,7 +194,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim level = SilaDocumentClassification.Parse(header("DocumentClassification"))
         If level = SilaDocumentClassificationLevel.Normal Then Return True
         Dim user = LoadUser(c, Nothing, actor, connectionString, False)
-        Return level <= SilaDocumentClassification.Clearance(Function(permission As String) user.Has(permission))
+        Return level <= SilaDocumentClassification.Clearance(Function(permission As String) user.Can(permission))
     End Function
 
     Private Shared Function BranchDocComparisonOther(c As SqlConnection, connectionString As String,

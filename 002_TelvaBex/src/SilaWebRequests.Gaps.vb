@@ -1,0 +1,15 @@
+Partial Public NotInheritable Class SilaWebRequests
+    Partial Friend NotInheritable Class WebUser
+        ' The request being executed for this user; set by ExecuteClassified.
+        Public RequestID As Guid
+
+        Public Function CanContext(permissionKey As String, context As VelratoPermissionContext) As Boolean
+            Return SilaPermissionEvaluator.EvaluateFor(Subject, permissionKey, context, False).ExecuteAllowed
+        End Function
+
+        ' Permission callback of the WhatsApp policy: only this user, with the permission.
+        Public Function WhatsAppTemplateAllowed(userId As Long?, permission As String) As Boolean
+            Return userId.HasValue AndAlso userId.Value = UserNo AndAlso Can(permission)
+        End Function
+    End Class
+End Class
