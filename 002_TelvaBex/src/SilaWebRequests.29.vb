@@ -262,7 +262,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 "SELECT ISNULL(TreeNum,N'') TreeNum,ISNULL(TreeName,N'') TreeName " &
                 "FROM dbo.TblTree WHERE TreeID=@a AND ISNULL(Del,0)<>1 AND ISNULL(HideTree,0)=0", "@a", documentId)
             If accountRows.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_DOCUMENT_NOT_FOUND", "document_id")
-            Dim accountKinds As List(Of CardKind) = AccountKinds(c, tx, documentId, False, False, False)
+            Dim accountKinds As List(Of CardKind) = SilaWebRequests.AccountKinds(c, tx, documentId, False, False, False)
             ' Either the general chart permission or the access key of any card kind the account
             ' belongs to is enough.
             If Not user.Can(ChartPermission) AndAlso

@@ -51,7 +51,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Throw New SilaWebRejection("WEB_DATE_INVALID", "captured_utc")
         End If
         RunAsWebUser(c, tx, user, connectionString, Sub()
-            Using command = Cmd(c, "EXEC sila_web.proc_set_crm_visit
+            Using command = VelratoStoreRepository.Cmd(c, tx, "EXEC sila_web.proc_set_crm_visit
                 @UserNo=@u,@SessionID=@s,@RequestID=@r,@Version=@v,@Action=@action,@ActivityID=@a,
                 @Latitude=@lat,@Longitude=@lng,@AccuracyMeters=@acc,@CapturedUtc=@cap,@Denied=@den,
                 @ConnectionString=@cs,@IsConfirmed=@ok")

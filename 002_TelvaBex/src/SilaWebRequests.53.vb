@@ -166,7 +166,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' A work_order that is not an object counts as absent and gives no values.
         Dim values = DesktopWorkOrderValues(c, tx, device, TryCast(body("work_order"), JObject), "work_order.")
         Dim lines = DesktopWorkOrderLines(c, tx, device, body("lines"), "lines", typed)
-        Dim saved As SilaWorkOrderCardResult
+        Dim saved As VelratoWorkOrderCardResult
         If create Then
             ' A create must carry none of the edit fields.
             If Present(body, "work_order_id") OrElse Present(body, "work_order_ref") OrElse Present(body, "old") OrElse Present(body, "old_lines") Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "old")

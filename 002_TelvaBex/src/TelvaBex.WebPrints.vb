@@ -88,7 +88,7 @@ Partial Public NotInheritable Class SilaWebPrints
              "@closing", (opening + debit - credit).ToString("G29", Globalization.CultureInfo.InvariantCulture),
              "@currency", native.CurrencyName, "@accountName", native.AccountName, "@scope", native.Request.ScopeLabel,
              "@l", shareLinkId, "@user", stamp.UserNo, "@account", native.Request.TreeID,
-             "@from", native.FromDate.Date, "@to", native.ToDate.Date, "@lines", rows.ToString(Formatting.None))
+             "@from", native.FromDate.Date, "@to", native.ToDate.Date, "@lines", rows.ToString(Newtonsoft.Json.Formatting.None))
         Return True
     End Function
 

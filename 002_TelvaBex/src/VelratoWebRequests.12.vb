@@ -100,7 +100,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If deleting Then
                 SilaReceiptEntryService.DeleteWebReceipt(c, tx, sheetID, documentID, CInt(user.UserNo))
                 ' COL_LENGTH lets this statement run on databases that have no EsalPrinted column.
-                Exec(c, tx, "IF COL_LENGTH(N'dbo.TblEsal',N'EsalPrinted') IS NOT NULL UPDATE dbo.TblEsal SET EsalPrinted=0 WHERE EsalID=@e AND DocumentType=@s", "@e", documentID, "@s", sheetID)
+                VelratoStoreRepository.Exec(c, tx, "IF COL_LENGTH(N'dbo.TblEsal',N'EsalPrinted') IS NOT NULL UPDATE dbo.TblEsal SET EsalPrinted=0 WHERE EsalID=@e AND DocumentType=@s", "@e", documentID, "@s", sheetID)
             Else
                 Dim lines As List(Of SilaWebRejection) = BranchDocEditReservation(c, tx, row, user,
                     TryCast(body("body"), JObject), target, force, eventDate, facts.ConnectionString)

@@ -42,7 +42,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If Not CountApproveAllowed(user.Subject) Then Return New SilaWebRejection("WEB_PERMISSION_DENIED", "kind")
         Dim saved As SilaItemJardMemoSaveResult = Nothing
         ' The printed number is read on the caller's transaction before switching to the web user.
-        Dim sheetNumber As String = CountPrintedNumber(c, tx, sessionId)
+        Dim sheetNumber As String = CountPrintedNumber(c, tx, sessionId)?.Item2
         Try
             ' Only rejections carrying BatchCountRejectedCode are turned into a return value. Any
             ' other exception propagates to the caller.
