@@ -395,6 +395,6 @@ Partial Public NotInheritable Class SilaWebPrints
         ' document state is applied.
         If beforeExport IsNot Nothing Then beforeExport(rep)
         ApplyDocumentState(rep, cs, "TblFatora", "FatoraID", sheetId, documentId)
-        Return ExportNumberPdf(rep, numberFormat, numberParameters, "FatoraPCs")
+        Return ExportNumberPdf(rep, numberFormat, numberParameters, {"FatoraPCs"})
     End Function
 End Class
