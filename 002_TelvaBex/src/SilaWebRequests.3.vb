@@ -24,7 +24,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
         ' The acting user is both the target permission ceiling and the change actor.
         Dim actorClearance As SilaDocumentClassificationLevel =
-            SilaDocumentClassification.Clearance(Function(levelNo) UserCanSeeDocumentLevel(user, levelNo))
+            SilaDocumentClassification.Clearance(Function(levelNo) user.Can(levelNo))
         Demand(user, "documents.classification.change", "kind")
         ' No one may classify a document above the highest level they can see themselves.
         If CByte(requestedLevel) > CByte(actorClearance) Then _

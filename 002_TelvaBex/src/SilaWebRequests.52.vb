@@ -136,7 +136,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim kind = Convert.ToString(row("Kind"), CultureInfo.InvariantCulture)
         Dim device = Convert.ToString(row("OfflineDevice"), CultureInfo.InvariantCulture)
         Dim pending As New DesktopWorkOrderFields With {.UserNo = user.UserNo,
-            .Grant = Function(code) AllowedDocType(user, code)}
+            .Grant = Function(code) user.Can(code)}
         Dim linksOwn As Boolean = False
         Select Case kind
             Case "sale.invoice", "sale.return", "purchase.invoice", "purchase.return",

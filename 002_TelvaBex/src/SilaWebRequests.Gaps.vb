@@ -12,4 +12,10 @@ Partial Public NotInheritable Class SilaWebRequests
             Return userId.HasValue AndAlso userId.Value = UserNo AndAlso Can(permission)
         End Function
     End Class
+
+    ' Each journal line carries the document's own dimensions, one copy per line.
+    Private Shared Function DimensionsForDocument(dims As DocDims) As DocDims
+        Return New DocDims With {.BranchID = dims.BranchID, .ProjectID = dims.ProjectID,
+            .ProjectItemID = dims.ProjectItemID, .BudgetAck = dims.BudgetAck}
+    End Function
 End Class
