@@ -192,16 +192,13 @@ Partial Public NotInheritable Class SilaWebRequests
     End Function
 
     Private Shared Sub BranchDocReceiptState(c As SqlConnection, tx As SqlTransaction, user As WebUser, t As DocTarget, post As Boolean)
-        Dim actor As lk = Nothing
-        actor = New lk With {
-            .ksu = user,
-            .kst = SilaPermissionCatalog.ReceiptPermissionKey(t.Kind, If(post, "approve", "cancel"))}
+        Dim permissionKey As String = SilaPermissionCatalog.ReceiptPermissionKey(t.Kind, If(post, "approve", "cancel"))
         ' Moves the receipt to state 1 when posting and to 0 otherwise, each under the matching
         ' approve or cancel permission key.
         SilaReceiptLifecycle.TransitionWithin(c, tx, t.DocumentID, t.SheetID, t.Kind, If(post, 1, 0),
-                                              actor.ksu.UserNo, BaseCurrency(c, tx), AddressOf actor.ksv)
+                                              user.UserNo, BaseCurrency(c, tx), Function(ctx) user.CanContext(permissionKey, ctx))
         Dim verb As String = If(post, "اعتماد", "تعليق")
-        BranchDocHistory(c, tx, actor.ksu, t.SheetID, t.DocumentID, t.DocumentNo,
+        BranchDocHistory(c, tx, user, t.SheetID, t.DocumentID, t.DocumentNo,
                          Convert.ToString(t.SheetRow("SheetName"), CultureInfo.InvariantCulture),
                          verb & " إيصال", verb)
     End Sub
