@@ -11,4 +11,17 @@ Partial Public NotInheritable Class SilaWebPrints
         e.Graph.DrawString("اسم المستخدم: " & userName & "        " & printDate.ToString("yyyy/MM/dd  HH:mm"), Color.Black,
                            New RectangleF(0, 0, e.Graph.ClientPageSize.Width, 20), BorderSide.None)
     End Sub
+
+    ' A shown filter as a whole number; missing, null or blank gives Nothing.
+    Private Shared Function LongParamValue(shown As Dictionary(Of String, Object), name As String) As Long?
+        If shown Is Nothing OrElse Not shown.ContainsKey(name) OrElse shown(name) Is Nothing Then Return Nothing
+        Dim text As String = Convert.ToString(shown(name), Globalization.CultureInfo.InvariantCulture)
+        If text.Trim() = "" Then Return Nothing
+        Return Convert.ToInt64(text, Globalization.CultureInfo.InvariantCulture)
+    End Function
+
+    ' A report job whose output is json: the loaded report's rows as JSON.
+    Private Shared Function DocumentJson(cs As String, user As PrintUser, job As DataRow) As String
+        Return ReportJson(LoadReport(cs, user, job))
+    End Function
 End Class
