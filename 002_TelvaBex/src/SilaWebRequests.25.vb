@@ -334,7 +334,7 @@ Partial Public NotInheritable Class SilaWebRequests
         DemandRequiredProject(user, transferDims, "project_id", toAccount, fromAccount)
         ' The budget check uses the amount converted at the rate and rounded to 3 places, for
         ' example 100 × 3.75 = 375.000.
-        MarkBudgetAlerts(c, tx, BudgetAlert(user, transferDims, "project_item_id", toAccount, fromAccount, Decimal.Round(transferAmount * transferRate, 3), 0D))
+        MarkBudgetAlerts(c, tx, {BudgetAlert(user, transferDims, "project_item_id", toAccount, fromAccount, Decimal.Round(transferAmount * transferRate, 3), 0D)})
         Dim transferShiftId As Long = OpenShift(c, tx, user, Nothing)
         Dim saved = SilaReceiptEntryService.SaveWebReceipt(c, tx, transfer, CInt(user.UserNo), transferShiftId, Nothing, False, Nothing)
         TagReceipt(c, tx, saved.DocumentType, saved.EsalID, saved.QaidID, transferDims, False)

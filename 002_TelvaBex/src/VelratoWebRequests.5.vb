@@ -103,9 +103,9 @@ Partial Public NotInheritable Class SilaWebRequests
         DemandRequiredProject(user, dimensions, "project_id", draft.DebitAccountId, draft.CreditAccountId)
         ' The budget check uses the amount times the rate, rounded to three places. For example,
         ' 100.5 at rate 3.75 gives 376.875. A missing amount counts as zero.
-        MarkBudgetAlerts(c, tx, BudgetAlert(user, dimensions, "project_item_id",
+        MarkBudgetAlerts(c, tx, {BudgetAlert(user, dimensions, "project_item_id",
                                             draft.DebitAccountId, draft.CreditAccountId,
-                                            Decimal.Round(draft.Amount.GetValueOrDefault() * draft.CurrSarf, 3), 0D))
+                                            Decimal.Round(draft.Amount.GetValueOrDefault() * draft.CurrSarf, 3), 0D)})
         Dim desktop = ReviewDesktopDocument(c, tx, request, body)
         Dim shiftDate As Date? = Nothing
         ' The desktop effective date is used only when it was not corrected and its period is not
