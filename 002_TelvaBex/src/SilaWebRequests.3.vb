@@ -24,7 +24,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
         ' The acting user is both the target permission ceiling and the change actor.
         Dim actorClearance As SilaDocumentClassificationLevel =
-            SilaDocumentClassification.Clearance(Function(levelNo) UserCanSeeDocumentLevel(user, levelNo))
+            SilaDocumentClassification.Clearance(Function(levelNo) user.Can(levelNo))
         Demand(user, "documents.classification.change", "kind")
         ' No one may classify a document above the highest level they can see themselves.
         If CByte(requestedLevel) > CByte(actorClearance) Then _
@@ -206,6 +206,10 @@ Partial Public NotInheritable Class SilaWebRequests
             FirstOrDefault(Function(p) Not names.Contains(p.Name))
         If unknown IsNot Nothing Then _
             Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", path & unknown.Name)
+    End Sub
+
+    Private Shared Sub Allow(j As JObject, path As String, ParamArray names As String())
+        Allow(j, path, DirectCast(names, IEnumerable(Of String)))
     End Sub
 
     Friend Shared Function Amount(j As JObject, name As String, field As String,
