@@ -51,7 +51,7 @@ Partial Public Class FrmQaidMaly
             ' The share rows go on the ma side. Currma holds the amount in the entry currency and
             ' ma holds that amount times CurrSarf, e.g. 40 at a rate of 1.5 gives ma 60. Currda
             ' and da stay 0 on these rows.
-            ERR = OBJ.AddFieldRow("TblQaid", WithNumericDimensionFields(New Dictionary(Of String, Object) From {{"QaidID", QaidID.Text},
+            ERR = OBJ.AddFieldRow("TblQaid", SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {{"QaidID", QaidID.Text},
                                                                                                                 {"DocumentType", DocumentType_Sheet},
                                                                                                                 {"DocumentID", OBJ.ToDec(QaidMalyID.Text, Nothing)},
                                                                                                                 {"TreeID", TempEsalHajezTreeID_NaqabaNisba},
@@ -71,7 +71,7 @@ Partial Public Class FrmQaidMaly
                 Call FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), "FrmQaidMaly.ReturnEsalHajezQaid", Me, ERR, "")
                 Exit Sub
             End If
-            ERR = OBJ.AddFieldRow("TblQaid", WithNumericDimensionFields(New Dictionary(Of String, Object) From {{"QaidID", QaidID.Text},
+            ERR = OBJ.AddFieldRow("TblQaid", SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {{"QaidID", QaidID.Text},
                                                                                                                 {"DocumentType", DocumentType_Sheet},
                                                                                                                 {"DocumentID", OBJ.ToDec(QaidMalyID.Text, Nothing)},
                                                                                                                 {"TreeID", TempEsalHajezTreeID_BaladyNisba},
@@ -90,7 +90,7 @@ Partial Public Class FrmQaidMaly
                 Exit Sub
             End If
 
-            ERR = OBJ.AddFieldRow("TblQaid", WithNumericDimensionFields(New Dictionary(Of String, Object) From {{"QaidID", QaidID.Text},
+            ERR = OBJ.AddFieldRow("TblQaid", SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {{"QaidID", QaidID.Text},
                                                                                                                 {"DocumentType", DocumentType_Sheet},
                                                                                                                 {"DocumentID", OBJ.ToDec(QaidMalyID.Text, Nothing)},
                                                                                                                 {"TreeID", TempEsalHajezTreeID_DriverNisba},
@@ -112,7 +112,7 @@ Partial Public Class FrmQaidMaly
             ' The closing row puts TempEsalHajez_Ma on the da side of TempEsalHajezTreeID_ma. The
             ' two sides are equal only when TempEsalHajez_Ma equals the three shares together,
             ' e.g. 30 + 20 + 50 = 100.
-            ERR = OBJ.AddFieldRow("TblQaid", WithNumericDimensionFields(New Dictionary(Of String, Object) From {{"QaidID", QaidID.Text},
+            ERR = OBJ.AddFieldRow("TblQaid", SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {{"QaidID", QaidID.Text},
                                                                                                                 {"DocumentType", DocumentType_Sheet},
                                                                                                                 {"DocumentID", OBJ.ToDec(QaidMalyID.Text, Nothing)},
                                                                                                                 {"TreeID", TempEsalHajezTreeID_ma},
@@ -152,7 +152,7 @@ Partial Public Class FrmQaidMaly
         ElseIf TempEsalHajezQaidType = "ReturnEsalHajezNisba" Then
             If SaveQaidID(TempEsalHajezQaidType, "") = False Then Exit Sub
             ' This branch reverses only the naqaba and balady shares and writes no driver row.
-            ERR = OBJ.AddFieldRow("TblQaid", WithNumericDimensionFields(New Dictionary(Of String, Object) From {{"QaidID", QaidID.Text},
+            ERR = OBJ.AddFieldRow("TblQaid", SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {{"QaidID", QaidID.Text},
                                                                                                                 {"DocumentType", DocumentType_Sheet},
                                                                                                                 {"DocumentID", OBJ.ToDec(QaidMalyID.Text, Nothing)},
                                                                                                                 {"TreeID", TempEsalHajezTreeID_NaqabaNisba},
@@ -170,7 +170,7 @@ Partial Public Class FrmQaidMaly
                 Call FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), "FrmQaidMaly.ReturnEsalHajezQaid", Me, ERR, "")
                 Exit Sub
             End If
-            ERR = OBJ.AddFieldRow("TblQaid", WithNumericDimensionFields(New Dictionary(Of String, Object) From {{"QaidID", QaidID.Text},
+            ERR = OBJ.AddFieldRow("TblQaid", SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {{"QaidID", QaidID.Text},
                                                                                                                 {"DocumentType", DocumentType_Sheet},
                                                                                                                 {"DocumentID", OBJ.ToDec(QaidMalyID.Text, Nothing)},
                                                                                                                 {"TreeID", TempEsalHajezTreeID_BaladyNisba},
@@ -190,7 +190,7 @@ Partial Public Class FrmQaidMaly
             End If
             ' Currda is the sum of the two shares, e.g. 30 + 20 = 50. Da multiplies that sum by
             ' CurrSarf once: 50 × 1.5 = 75, which equals the two ma rows 45 + 30.
-            ERR = OBJ.AddFieldRow("TblQaid", WithNumericDimensionFields(New Dictionary(Of String, Object) From {{"QaidID", QaidID.Text},
+            ERR = OBJ.AddFieldRow("TblQaid", SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {{"QaidID", QaidID.Text},
                                                                                                                 {"DocumentType", DocumentType_Sheet},
                                                                                                                 {"DocumentID", OBJ.ToDec(QaidMalyID.Text, Nothing)},
                                                                                                                 {"TreeID", TempEsalHajezTreeID_ma},
@@ -221,7 +221,7 @@ Partial Public Class FrmQaidMaly
             If SaveQaidID(TempEsalHajezQaidType, "") = False Then Exit Sub
             ' One ma row for the driver share and one da row on TempEsalHajezTreeID_ma for the
             ' same amount. Both sides are built from the same variable, so they always match.
-            ERR = OBJ.AddFieldRow("TblQaid", WithNumericDimensionFields(New Dictionary(Of String, Object) From {{"QaidID", QaidID.Text},
+            ERR = OBJ.AddFieldRow("TblQaid", SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {{"QaidID", QaidID.Text},
                                                                                                                 {"DocumentType", DocumentType_Sheet},
                                                                                                                 {"DocumentID", OBJ.ToDec(QaidMalyID.Text, Nothing)},
                                                                                                                 {"TreeID", TempEsalHajezTreeID_DriverNisba},
@@ -240,7 +240,7 @@ Partial Public Class FrmQaidMaly
                 Exit Sub
             End If
 
-            ERR = OBJ.AddFieldRow("TblQaid", WithNumericDimensionFields(New Dictionary(Of String, Object) From {{"QaidID", QaidID.Text},
+            ERR = OBJ.AddFieldRow("TblQaid", SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {{"QaidID", QaidID.Text},
                                                                                                                 {"DocumentType", DocumentType_Sheet},
                                                                                                                 {"DocumentID", OBJ.ToDec(QaidMalyID.Text, Nothing)},
                                                                                                                 {"TreeID", TempEsalHajezTreeID_ma},

@@ -18,7 +18,7 @@ Partial Public Class FrmQaidMaly
         If Not QaidQuickCanEdit() OrElse
            _qaidQuickBook Is Nothing OrElse
            Not GridView1.ActiveEditor Is Nothing OrElse
-           (_qaidQuickState.State <> VelratoQaidEntryState.Ready AndAlso
+           (_qaidQuickState.State <> VelratoQaidEntryState.Idle AndAlso
             _qaidQuickState.State <> VelratoQaidEntryState.Editing) Then
             Return False
         End If
@@ -110,7 +110,7 @@ Partial Public Class FrmQaidMaly
             End If
 
             If manageState Then
-                stateStarted = _qaidQuickState.TryBegin(VelratoQaidEntryState.Saving)
+                stateStarted = _qaidQuickState.TryBegin(VelratoQaidEntryState.SavingLine)
                 ' If another operation holds the state, result stays Nothing, so no message is
                 ' shown.
                 If Not stateStarted Then Return False

@@ -455,7 +455,7 @@ Partial Public Class FrmQaidMaly
         Dim canEdit As Boolean = QaidQuickCanEdit()
         ' The entry state is taken only when editing is allowed. The Finally block releases it in
         ' that same case.
-        If canEdit AndAlso Not _qaidQuickState.TryBegin(VelratoQaidEntryState.LookupOpen) Then Return
+        If canEdit AndAlso Not _qaidQuickState.TryBegin(VelratoQaidEntryState.Searching) Then Return
 
         Dim clientKey As Guid = line.ClientKey
         Dim save As Boolean

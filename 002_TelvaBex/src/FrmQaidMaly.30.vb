@@ -413,7 +413,7 @@ Partial Public Class FrmQaidMaly
 
         ' The Saving state is entered only after validation and the budget prompt, so a rejected
         ' or cancelled line never leaves the state busy.
-        If manageState AndAlso Not _qaidQuickState.TryBegin(VelratoQaidEntryState.Saving) Then
+        If manageState AndAlso Not _qaidQuickState.TryBegin(VelratoQaidEntryState.SavingLine) Then
             Return VelratoQaidLineSaveResult.Failure("", "", "BUSY")
         End If
 
@@ -459,12 +459,12 @@ Partial Public Class FrmQaidMaly
                 _qaidQuickBook.PromoteSaved(line)
                 QaidQuickAfterLineSaved(line, isNewLine)
                 QaidQuickRefreshTotals()
-                VelratoQaidQuickGridDiagnostics.Write("SAVE_OK", requestID, line.QaidID, line.IDNumber, VelratoQaidEntryState.Saving, "", stopwatch.ElapsedMilliseconds)
+                VelratoQaidQuickGridDiagnostics.Write("SAVE_OK", requestID, line.QaidID, line.IDNumber, VelratoQaidEntryState.SavingLine, "", stopwatch.ElapsedMilliseconds)
                 Return result
             End If
 
             QaidRecordNativeSaveFailure(result.ErrorCode)
-            VelratoQaidQuickGridDiagnostics.Write("SAVE_FAILED", requestID, line.QaidID, line.IDNumber, VelratoQaidEntryState.Saving, result.ErrorCode, stopwatch.ElapsedMilliseconds)
+            VelratoQaidQuickGridDiagnostics.Write("SAVE_FAILED", requestID, line.QaidID, line.IDNumber, VelratoQaidEntryState.SavingLine, result.ErrorCode, stopwatch.ElapsedMilliseconds)
             If showMessage Then QaidQuickShowValidation(result)
             Return result
         Catch ex As Exception
@@ -476,10 +476,10 @@ Partial Public Class FrmQaidMaly
             If knownSaveResult IsNot Nothing Then
                 _qaidKnownSaveNeedsReload = True
                 line.RequiresReconcile = True
-                VelratoQaidQuickGridDiagnostics.Write("SAVE_UI_FAILED", requestID, line.QaidID, line.IDNumber, VelratoQaidEntryState.Saving, ex.GetType().Name, stopwatch.ElapsedMilliseconds)
+                VelratoQaidQuickGridDiagnostics.Write("SAVE_UI_FAILED", requestID, line.QaidID, line.IDNumber, VelratoQaidEntryState.SavingLine, ex.GetType().Name, stopwatch.ElapsedMilliseconds)
                 Return knownSaveResult
             End If
-            VelratoQaidQuickGridDiagnostics.Write("SAVE_FAILED", requestID, line.QaidID, line.IDNumber, VelratoQaidEntryState.Saving, "SAVE_EXCEPTION", stopwatch.ElapsedMilliseconds)
+            VelratoQaidQuickGridDiagnostics.Write("SAVE_FAILED", requestID, line.QaidID, line.IDNumber, VelratoQaidEntryState.SavingLine, "SAVE_EXCEPTION", stopwatch.ElapsedMilliseconds)
             Dim failed As VelratoQaidLineSaveResult = VelratoQaidLineSaveResult.Failure("", "", "SAVE_EXCEPTION")
             If showMessage Then QaidQuickShowValidation(failed)
             Return failed

@@ -169,7 +169,7 @@ Partial Public Class FrmQaidMaly
         If Not QaidQuickCanEdit() Then Return False
         ' While a validation message is showing or the entry state has moved past Pristine or
         ' Editing, every key is swallowed so typing cannot change a line in the middle of a save.
-        If _qaidQuickShowingValidation OrElse (_qaidQuickState.State <> VelratoQaidEntryState.Pristine AndAlso _qaidQuickState.State <> VelratoQaidEntryState.Editing) Then
+        If _qaidQuickShowingValidation OrElse (_qaidQuickState.State <> VelratoQaidEntryState.Idle AndAlso _qaidQuickState.State <> VelratoQaidEntryState.Editing) Then
             e.Handled = True
             e.SuppressKeyPress = True
             Return True

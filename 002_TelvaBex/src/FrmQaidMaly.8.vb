@@ -129,7 +129,7 @@ Partial Public Class FrmQaidMaly
 
         fallbackColumn = GridView1.FocusedColumn
         mode = QaidGridShortcutModeFromColumn(fallbackColumn)
-        If mode = QaidGridShortcutAmountMode.None Then Return False
+        If mode = QaidGridShortcutAmountMode.NotSet Then Return False
 
         row = Nothing
         rowHandle = -1

@@ -42,7 +42,7 @@ Partial Public Class FrmQaidMaly
 
             ' Blocks a second lookup from opening while one is running. Complete sits in Finally
             ' so a failing picker cannot leave the state stuck.
-            If Not _qaidQuickState.TryBegin(VelratoQaidEntryState.LookupOpen) Then Return
+            If Not _qaidQuickState.TryBegin(VelratoQaidEntryState.Searching) Then Return
 
             ' Keep the key rather than the object. After the dialogs the line is fetched again
             ' from the book, and the method stops if it is gone.

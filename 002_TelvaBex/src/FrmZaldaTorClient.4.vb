@@ -133,12 +133,12 @@ Partial Public Class FrmZaldaTorClient
         Try
             If draft Is Nothing OrElse request Is Nothing OrElse draft.Attachments Is Nothing Then Return
             For Each nugget In ZaldaTorEnvironmentSnapshot.Collect(request)
-                ' Every snapshot entry gets its own upload id and is sent as a Screenshot.
+                ' Every snapshot entry gets its own upload id and is sent as issue evidence.
                 draft.Attachments.Add(New ZaldaTorPendingAttachment With {
                                       .UploadRequestId = Guid.NewGuid(),
                                       .FileName = nugget.Key,
                                       .Content = nugget.Value,
-                                      .Kind = ZaldaTor.Core.SupportAttachmentKind.Screenshot
+                                      .Kind = ZaldaTor.Core.SupportAttachmentKind.IssueEvidence
                                       })
             Next
         Catch
@@ -207,15 +207,15 @@ Partial Public Class FrmZaldaTorClient
     End Function
 
     Private Function TryStageAttachment(fileName As String, content As Byte(), ByRef failureReason As String) As Guid?
-        ' Wave files are always Voice whatever the combo says. Otherwise index 0 means Screenshot
-        ' and any other index means Arbitrary.
+        ' Wave files are always VoiceMessage whatever the combo says. Otherwise index 0 means IssueEvidence
+        ' and any other index means Other.
         Dim kind = If(IsWaveAttachment(fileName),
-            ZaldaTor.Core.SupportAttachmentKind.Voice,
-            If(cmbStagedAttachmentKind.SelectedIndex = 0, ZaldaTor.Core.SupportAttachmentKind.Screenshot, ZaldaTor.Core.SupportAttachmentKind.Arbitrary))
+            ZaldaTor.Core.SupportAttachmentKind.VoiceMessage,
+            If(cmbStagedAttachmentKind.SelectedIndex = 0, ZaldaTor.Core.SupportAttachmentKind.IssueEvidence, ZaldaTor.Core.SupportAttachmentKind.Other))
         ' Voice and non-voice files are counted separately, while the byte total covers every
         ' kind. None of these include the file being added.
-        Dim currentCount = _stagedAttachments.Where(Function(item) item.Kind <> ZaldaTor.Core.SupportAttachmentKind.Voice).Count()
-        Dim currentVoiceCount = _stagedAttachments.Where(Function(item) item.Kind = ZaldaTor.Core.SupportAttachmentKind.Voice).Count()
+        Dim currentCount = _stagedAttachments.Where(Function(item) item.Kind <> ZaldaTor.Core.SupportAttachmentKind.VoiceMessage).Count()
+        Dim currentVoiceCount = _stagedAttachments.Where(Function(item) item.Kind = ZaldaTor.Core.SupportAttachmentKind.VoiceMessage).Count()
         Dim currentTotalBytes = _stagedAttachments.Sum(Function(file) CLng(file.Content.LongLength))
         Dim input As New ZaldaTor.Core.SupportAttachmentInput With {.FileName = fileName, .Content = content, .Kind = kind}
         Dim policy = ZaldaTor.Core.SupportAttachmentPolicy.Validate(input, currentCount, currentVoiceCount, currentTotalBytes)
@@ -261,7 +261,7 @@ Partial Public Class FrmZaldaTorClient
         Try
             ' The file name is checked as well, so a wave file is played even when its kind is not
             ' Voice.
-            If stagedFile.Kind = ZaldaTor.Core.SupportAttachmentKind.Voice OrElse IsWaveAttachment(stagedFile.FileName) Then
+            If stagedFile.Kind = ZaldaTor.Core.SupportAttachmentKind.VoiceMessage OrElse IsWaveAttachment(stagedFile.FileName) Then
                 OpenVoicePlayer(stagedFile.FileName, stagedFile.Content, Nothing)
             Else
                 _attachmentOpener.OpenWithDefaultApplication(stagedFile.FileName, stagedFile.Content)

@@ -166,11 +166,11 @@ Partial Public Class FrmZaldaTorClient
                 Return
             End If
 
-            ' Index 0 maps to Conversation. Any other index, including -1 when nothing is
-            ' selected, maps to Evidence.
+            ' Index 0 maps to IssueEvidence. Any other index, including -1 when nothing is
+            ' selected, maps to Other.
             Dim attachmentKind = If(cmbAttachmentKind.SelectedIndex = 0,
-                                   SupportAttachmentKind.Conversation,
-                                   SupportAttachmentKind.Evidence)
+                                   SupportAttachmentKind.IssueEvidence,
+                                   SupportAttachmentKind.Other)
             ' Ticket and version are captured before the await, so a selection change during the
             ' upload does not change the target.
             Dim ticketId = _selectedTicketId

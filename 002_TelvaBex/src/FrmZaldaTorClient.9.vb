@@ -119,14 +119,14 @@ Partial Public Class FrmZaldaTorClient
                 ' Built from the bundle ID and the part name, so uploading the same bundle again
                 ' gives each part the same ID it had before.
                 Dim partUploadId = DeterministicUploadId(uploadBaseId, part.Key)
-                ' Any part that is not a wave file is sent as an image.
+                ' Any part that is not a wave file is sent as Other.
                 Dim attachment = New ZaldaTorPendingAttachment() With {
                     .UploadRequestId = partUploadId,
                     .FileName = part.Key,
                     .Content = part.Value,
                     .Kind = If(IsWaveAttachment(part.Key),
                                SupportAttachmentKind.VoiceMessage,
-                               SupportAttachmentKind.Image)
+                               SupportAttachmentKind.Other)
                 }
                 ' Each upload returns the ticket's new row version, and the next part must send
                 ' it. Parts therefore go up one at a time and in order, because a stale version

@@ -8,6 +8,7 @@ Public Enum VelratoQaidEntryState
     Discarding
     Navigating
     Searching
+    Posting
 End Enum
 
 ''' <summary>

@@ -16,7 +16,7 @@ Public NotInheritable Class ZaldaTorClientPresenter
         Select Case item.Kind
             Case SupportConversationKind.ClientMessage : Return "client"
             ' A resolution is drawn with the same key as staff messages.
-            Case SupportConversationKind.VelratoMessage, SupportConversationKind.Resolution : Return "velrato"
+            Case SupportConversationKind.VelratoMessage : Return "velrato"
             Case SupportConversationKind.InternalNote : Return "internal"
             Case Else : Return "system"
         End Select
