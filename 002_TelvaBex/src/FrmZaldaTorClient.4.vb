@@ -92,7 +92,7 @@ Partial Public Class FrmZaldaTorClient
             If(_transport.IsUnregistered, "بلا تفعيل — سيصل طلبك لفريق نوفا", "متصل بخدمة الدعم الفني"))
         If _transport IsNot Nothing AndAlso _transport.IsUnregistered Then lblConnectionState.Text = Convert.ToString(lblConnectionState.Tag)
         RefreshProblemRecordingState()
-        ChAttachBackup.Visible = TelvaBex.VelratoOffsiteBackupWorker.CanUploadFromThisInstall()
+        ChAttachBackup.Visible = TelvaBex.SilaOffsiteBackupWorker.CanUploadFromThisInstall()
         ' Restore layout after the controls get their initial designer values.
         RestoreLayout()
         ' One-shot: pending attachment paths are staged once, then consumed here.

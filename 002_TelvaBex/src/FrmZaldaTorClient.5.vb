@@ -584,7 +584,7 @@ Partial Public Class FrmZaldaTorClient
 
     Private Sub ProblemDetailsClick(ByVal sender As Object, ByVal e As EventArgs) Handles BtnProblemDetails.Click
         If _lastSupportFailure IsNot Nothing Then
-            Using details As New FrmSilaErrorDetails(_lastSupportFailureCaption, _lastSupportFailure)
+            Using details As New FrmVelratoErrorDetails(_lastSupportFailureCaption, _lastSupportFailure)
                 details.ShowNative(Me)
             End Using
         End If

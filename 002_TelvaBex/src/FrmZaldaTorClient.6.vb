@@ -158,7 +158,7 @@ Partial Public Class FrmZaldaTorClient
                 existingAttachmentCount,
                 existingTotalBytes)
             If Not validation.IsValid Then
-                FrmSilaErrorDetails.ShowResultFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.",
+                FrmVelratoErrorDetails.ShowResultFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.",
                                                       validation.ErrorMessage,
                                                       "FrmZaldaTorClient.btnAttachmentAdd_Click",
                                                       Me,

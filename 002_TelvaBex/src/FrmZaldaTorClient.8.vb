@@ -94,7 +94,7 @@ Partial Public Class FrmZaldaTorClient
                     .ClientName = buildClientName,
                     .ClientContact = txtRequesterContact.Text,
                     .RequestedBy = txtRequesterName.Text,
-                    .Product = Convert.ToString(SilaName),
+                    .Product = Convert.ToString(VelratoName),
                     .Version = Application.ProductVersion,
                     .Subject = If(String.IsNullOrWhiteSpace(txtSubject.Text), "مشكلة مسجلة في النظام", txtSubject.Text),
                     .Description = If(String.IsNullOrWhiteSpace(memoDescription.Text), "أرفقت حزمة المشكلة التي تضم السجل والمرفقات. أرجو مراجعة التفاصيل.", memoDescription.Text),

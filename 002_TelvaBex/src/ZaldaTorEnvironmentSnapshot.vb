@@ -73,7 +73,7 @@ Public NotInheritable Class ZaldaTorEnvironmentSnapshot
         Catch
         End Try
         Try
-            request.BrandName = Convert.ToString(SilaName)
+            request.BrandName = Convert.ToString(VelratoName)
         Catch
         End Try
         Try

@@ -178,7 +178,7 @@ Public NotInheritable Class ZaldaTorRuntime
         Dim deviceIdentity = New ZaldaTorDeviceIdentity() With {
             .IsUnregistered = isUnregistered,
             .WindowsUser = Environment.UserName,
-            .VelratoUser = Convert.ToString(TelvaBexModule.UserCaption),
+            .SilaUser = Convert.ToString(TelvaBexModule.UserCaption),
             .CompanyName = If(String.IsNullOrWhiteSpace(localCompanyName), Convert.ToString(TelvaBexModule.SysCompanyName), localCompanyName),
             .AppCode = If(isUnregistered, "TelvaBex", My.Settings.ApplicationName_),
             .ActivationCode = If(isUnregistered, String.Empty, GlobalVariables.ActivationKeyCode),
