@@ -335,7 +335,7 @@ Partial Public Class FrmQaidMaly
                     GroupDefultCurrQema.Visible = True
                     If Not BarQaidTaswya Then
                         CurrName.Width = 151
-                        CurrName.Location = New Point(TreeName.Location.X + TreeName.Width - CurrName.Width, CurrName.Location.Y)
+                        CurrName.Location = New Drawing.Point(TreeName.Location.X + TreeName.Width - CurrName.Width, CurrName.Location.Y)
                     End If
                 ElseIf HasCurr = False Then
                     Me.GridView1.Columns.ColumnByName(colCurrName.Name).Visible = False
@@ -345,7 +345,7 @@ Partial Public Class FrmQaidMaly
                     GroupDefultCurrQema.Visible = False
                     If Not BarQaidTaswya Then
                         CurrName.Width = 451
-                        CurrName.Location = New Point(BtnKashfHesab.Location.X, CurrName.Location.Y)
+                        CurrName.Location = New Drawing.Point(BtnKashfHesab.Location.X, CurrName.Location.Y)
                     End If
                 End If
 

@@ -322,7 +322,7 @@ Partial Public Class FrmQaidMaly
         ERR = OBJ.AddNewRowByDataTable(Strx, DT)
         If ERR.Trim <> "" Then FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), "FrmQaidMaly.BtnCopyQaid_Click", Me, ERR) : Exit Sub
 
-        FillGrid(ID:=OBJ.ToDec(IDNumber.Text, Nothing))
+        FillGrid(focusedRowIDNumber:=OBJ.ToDec(IDNumber.Text, Nothing))
 
         Dim txt As String
         txt = "إعداد قيـد مماثل من [ " & LblTitel.Text & " ] رقم: [ " & QaidMalyID.Text & " ]  عند الساعة:  " & Now() & "  "

@@ -138,7 +138,7 @@ Partial Public Class FrmQaidMaly
 
             ' Line order is 1-based in list position: three rows get 1, 2 and 3.
             For index As Integer = 0 To rows.Count - 1
-                rows(index).SilaLineOrder = index + 1
+                rows(index).VelratoLineOrder = index + 1
                 rows(index).AcceptPersisted()
             Next
             _qaidQuickBook.AcceptSavedOrder()

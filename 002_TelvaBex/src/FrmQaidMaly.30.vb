@@ -303,7 +303,7 @@ Partial Public Class FrmQaidMaly
                                           ' The grid may be rebound before the queued call runs,
                                           ' so the line and its row handle are looked up again by
                                           ' ClientKey.
-                                          Dim freshLine As VelratoQaidLineDraft = _qaidQuickBook.LineByClientKey(clientKey)
+                                          Dim freshLine As VelratoQaidLineDraft = _qaidQuickBook.FindByClientKey(clientKey)
                                           If freshLine Is Nothing Then Return
 
                                           Dim handle As Integer = QaidQuickFindRowHandle(freshLine.ClientKey)

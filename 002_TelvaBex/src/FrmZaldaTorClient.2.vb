@@ -212,7 +212,7 @@ Partial Class FrmZaldaTorClient
         view.OptionsView.ColumnAutoWidth = True
         view.OptionsSelection.EnableAppearanceFocusedCell = False
         view.OptionsCustomization.AllowGroup = False
-        view.FocusRectStyle = DrawFocusRectStyle.RowFocus
+        view.FocusRectStyle = DevExpress.XtraGrid.Views.Grid.DrawFocusRectStyle.RowFocus
         view.RowHeight = 26
         ' Headers and rows share the same centred alignment. UseTextOptions must be True or the
         ' alignment is ignored.

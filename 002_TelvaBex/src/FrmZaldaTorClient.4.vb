@@ -273,9 +273,9 @@ Partial Public Class FrmZaldaTorClient
 
     Private Sub ApplyUnavailableInitialLanding()
         Dim decision As ZaldaTorInitialLandingDecision = Nothing
-        ' The policy is asked with an empty list. Only a MyRequests decision clears the selection
+        ' The policy is asked with an empty list. Only a NewRequest decision clears the selection
         ' and switches to the new-request tab.
-        If _initialLandingPolicy.TryResolve(New List(Of ZaldaTorTicketListItemViewModel)(), decision) AndAlso decision IsNot Nothing AndAlso decision.Target = ZaldaTorInitialLandingDecision.Destination.MyRequests Then
+        If _initialLandingPolicy.TryResolve(New List(Of ZaldaTorTicketListItemViewModel)(), decision) AndAlso decision IsNot Nothing AndAlso decision.Target = ZaldaTorInitialLandingTarget.NewRequest Then
             ResetTicketSelection()
             tabsSupport.SelectedTabPage = tabNewRequest
         End If

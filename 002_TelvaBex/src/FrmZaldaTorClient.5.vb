@@ -201,7 +201,7 @@ Partial Public Class FrmZaldaTorClient
 
     Private Function HasActiveTicket() As Boolean
         Return _
-            Not ZaldaTorNewTicketAvailability.CanCreate(_activeTicketId > 0, _ticketListLoaded, _hasPendingLocalTicket)
+            Not ZaldaTorNewTicketAvailability.CanCreate(_activeTicketId > 0, _ticketListLoaded, If(_hasPendingLocalTicket, 1, 0))
     End Function
 
     Private Function CanSelectedTicketAcceptConversation() As Boolean

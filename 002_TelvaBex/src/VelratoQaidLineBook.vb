@@ -127,6 +127,13 @@ Friend NotInheritable Class VelratoQaidLineBook
         Return _lines.FirstOrDefault(Function(line) line IsNot Nothing AndAlso line.ClientKey = clientKey)
     End Function
 
+    ''' <summary>The unsaved entry line, or Nothing when there is none.</summary>
+    Public ReadOnly Property NewEntryDraft As VelratoQaidLineDraft
+        Get
+            Return _lines.FirstOrDefault(Function(line) line IsNot Nothing AndAlso line.IDNumber <= 0)
+        End Get
+    End Property
+
     Public Function FindByIDNumber(idNumber As Long) As VelratoQaidLineDraft
         If idNumber <= 0 Then Return Nothing
         Return _lines.FirstOrDefault(Function(line) line IsNot Nothing AndAlso line.IDNumber = idNumber)
