@@ -1,3 +1,4 @@
+Imports DevExpress.XtraEditors
 Imports DevExpress.XtraEditors.Controls
 
 Partial Public Class FrmQaidMaly
