@@ -18,7 +18,7 @@ Partial Public Class FrmQaidMaly
         If Not QaidQuickCanEdit() OrElse
            _qaidQuickBook Is Nothing OrElse
            Not GridView1.ActiveEditor Is Nothing OrElse
-           (_qaidQuickState.State <> VelratoQaidEntryState.Ready AndAlso
+           (_qaidQuickState.State <> VelratoQaidEntryState.Idle AndAlso
             _qaidQuickState.State <> VelratoQaidEntryState.Editing) Then
             Return False
         End If
@@ -110,7 +110,7 @@ Partial Public Class FrmQaidMaly
             End If
 
             If manageState Then
-                stateStarted = _qaidQuickState.TryBegin(VelratoQaidEntryState.Saving)
+                stateStarted = _qaidQuickState.TryBegin(VelratoQaidEntryState.SavingLine)
                 ' If another operation holds the state, result stays Nothing, so no message is
                 ' shown.
                 If Not stateStarted Then Return False
@@ -138,7 +138,7 @@ Partial Public Class FrmQaidMaly
 
             ' Line order is 1-based in list position: three rows get 1, 2 and 3.
             For index As Integer = 0 To rows.Count - 1
-                rows(index).SilaLineOrder = index + 1
+                rows(index).VelratoLineOrder = index + 1
                 rows(index).AcceptPersisted()
             Next
             _qaidQuickBook.AcceptSavedOrder()

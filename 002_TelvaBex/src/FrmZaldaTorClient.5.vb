@@ -201,7 +201,7 @@ Partial Public Class FrmZaldaTorClient
 
     Private Function HasActiveTicket() As Boolean
         Return _
-            Not ZaldaTorNewTicketAvailability.CanCreate(_activeTicketId > 0, _ticketListLoaded, _hasPendingLocalTicket)
+            Not ZaldaTorNewTicketAvailability.CanCreate(_activeTicketId > 0, _ticketListLoaded, If(_hasPendingLocalTicket, 1, 0))
     End Function
 
     Private Function CanSelectedTicketAcceptConversation() As Boolean
@@ -584,7 +584,7 @@ Partial Public Class FrmZaldaTorClient
 
     Private Sub ProblemDetailsClick(ByVal sender As Object, ByVal e As EventArgs) Handles BtnProblemDetails.Click
         If _lastSupportFailure IsNot Nothing Then
-            Using details As New FrmSilaErrorDetails(_lastSupportFailureCaption, _lastSupportFailure)
+            Using details As New FrmVelratoErrorDetails(_lastSupportFailureCaption, _lastSupportFailure)
                 details.ShowNative(Me)
             End Using
         End If
