@@ -333,10 +333,9 @@ Partial Public Class FrmCrmDeals
     ' طيّ العمود أو فرده: تفضيل شخصي يُحفظ على الخادم.
     Private Sub Board_ColumnToggleRequested(stageId As Long) Handles Board.ColumnToggleRequested
         SafeRun(Sub()
-                    ' This toggles the stage. The whole set is saved as a comma-separated ID list
-                    ' under a single key.
-                    If collapsed.Contains(stageId) Then collapsed.Remove(stageId) Else collapsed.Add(stageId)
-                    service.SavePreference("BoardCollapsed", "0", String.Join(",", collapsed))
+                    ' This toggles the stage; ToggleColumn saves the whole set under the Board
+                    ' "Columns" preference.
+                    ToggleColumn(stageId)
                     Reload()
                 End Sub)
     End Sub
@@ -344,7 +343,7 @@ Partial Public Class FrmCrmDeals
     ' نقل مرحلة على اللوحة.
     Private Sub Board_StageMoved(stageId As Long, targetStageId As Long) Handles Board.StageMoved
         SafeRun(Sub()
-                    service.FollowDeal(stageId, targetStageId)
+                    DropStage(stageId, targetStageId)
                     Reload()
                 End Sub)
     End Sub
@@ -359,8 +358,8 @@ Partial Public Class FrmCrmDeals
         ShowDetails(row)
 
         Dim cardMenu As New ContextMenuStrip() With {.RightToLeft = System.Windows.Forms.RightToLeft.Yes, .Font = New Font("Segoe UI", 10)}
-        cardMenu.Items.Add("فتح الفرصة", Nothing, AddressOf OpenDealButton_Click)
-        cardMenu.Items.Add("متابعة جديدة", Nothing, AddressOf FollowButton_Click)
+        cardMenu.Items.Add("فتح الفرصة", Nothing, AddressOf BtnOpen_Click)
+        cardMenu.Items.Add("متابعة جديدة", Nothing, AddressOf BtnFollowup_Click)
         cardMenu.Items.Add("ملف العميل", Nothing, Sub() OpenCustomerFile())
         cardMenu.Items.Add("عرض سعر", Nothing, Sub() RunNewQuotation())
 

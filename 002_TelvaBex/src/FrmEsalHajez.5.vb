@@ -170,11 +170,11 @@ Partial Public Class FrmEsalHajez
         End Using
         ' The extras refresh in a guarded worker, so a failure here is shown as
         ' a message without hiding the header refresh that precedes it.
-        Dim extrasSql As String = EsalExtrasQueries()
+        Dim extrasSql As List(Of String) = EsalExtrasQueries()
         ' Captured on the UI thread, because the worker must not read OBJ or controls.
         Dim connectionString As String = OBJ.SQLconn.ConnectionString
-        FastSaveGate.Run(Function() ScreenLoadQueries.FetchData(connectionString, extrasSql),
-                         AddressOf LoadEsalExtras,
+        FastSaveGate.Run(Function() SilaFastSaveGate.ReadBatch(connectionString, extrasSql),
+                         Sub(results As DataSet) ApplyEsalExtras(results, True),
                          Nothing,
                          "تم حفظ الإيصال، وتعذر تحديث عرضه. أعد فتحه للمراجعة.")
     End Sub
