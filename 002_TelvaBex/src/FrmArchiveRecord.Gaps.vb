@@ -28,4 +28,31 @@ Partial Public Class FrmArchiveRecord
     Private Sub ExportCurrentFile(sender As Object, e As EventArgs)
         ExportClicked(MenuExport, e)
     End Sub
+
+    ''' <summary>
+    ''' A double click on the files grid opens the focused file outside, as the archive centre's
+    ''' grid does and as the open-outside menu item does.
+    ''' </summary>
+    Private Sub OpenFocusedFile(sender As Object, e As EventArgs)
+        ExportClicked(MenuOpenExternal, e)
+    End Sub
+
+    ''' <summary>
+    ''' Every change to entries refreshes what depends on them: the save-scan item, the WhatsApp
+    ''' item, the status text and the chips.
+    ''' </summary>
+    Private Sub EntriesChanged(sender As Object, e As System.ComponentModel.ListChangedEventArgs)
+        ApplyAvailability()
+    End Sub
+
+    ''' <summary>
+    ''' A saved recording is a new archive file, so the archive list is read again.
+    ''' </summary>
+    Private Async Sub RecordAudioSaved(sender As Object, e As EventArgs)
+        Try
+            Await RefreshArchiveAsync()
+        Catch ex As Exception
+            ShowError(ex)
+        End Try
+    End Sub
 End Class

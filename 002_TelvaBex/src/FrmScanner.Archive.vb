@@ -98,7 +98,7 @@ Partial Public Class FrmScanner
         AddHandler VelratoDocumentClassificationRuntime.AccessInvalidated, AddressOf ClassificationAccessInvalidated
         WireWorkspace()
         ' Any add, remove or item change in entries refreshes the counters.
-        AddHandler entries.ListChanged, Sub() RefreshArchiveCounters()
+        AddHandler entries.ListChanged, Sub() ApplyAvailability()
         ' This runs after InitializeComponent so every designer child control is registered as
         ' a drop target.
         RegisterDropSurface(Me)
