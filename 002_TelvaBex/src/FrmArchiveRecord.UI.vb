@@ -103,11 +103,7 @@ Partial Public Class FrmArchiveRecord
             ' Database calls run off the UI thread. Code after Await updates controls back on it.
             Await Task.Run(
                 Sub()
-                    SetupArchiveGroupFunctions()
-                    If action = "Create" Then createCustomGroup(replacement)
-                    If action = "CreateChild" Then createCustomGroupUpTree(name & " / " & replacement)
-                    If action = "Delete" Then deleteGroup(name)
-                    If action = "Rename" Then changeGroupName(name, replacement)
+                    archiveStore.ChangeGroup(action, name, replacement, chosen)
                 End Sub)
             If action = "Move" OrElse action = "Rename" Then
                 For Each archiveEntry In chosen

@@ -16,4 +16,25 @@ Partial Public Class FrmScanner
             ShowError(ex)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' A group shows in the folder being browsed when it is a direct child of it: its parent is
+    ''' the registered one, or else the path before its last " / " ("" for a top-level group,
+    ''' which the root lists).
+    ''' </summary>
+    Private Function ArchiveMatch(group As String) As Boolean
+        Dim parent As String = Nothing
+        If Not groupParents.TryGetValue(group, parent) Then
+            Dim cut = group.LastIndexOf(" / ", StringComparison.Ordinal)
+            parent = If(cut < 0, "", group.Substring(0, cut))
+        End If
+        Return String.Equals(parent, If(browseFolder, ""), StringComparison.Ordinal)
+    End Function
+
+    ''' <summary>
+    ''' A file shows in folder when its group, with the "no group" forms read as "", is that folder.
+    ''' </summary>
+    Private Function ArchiveMatch(entry As SilaArchiveEntry, folder As String) As Boolean
+        Return VelratoArchiveGroups.Normalize(entry.FileGroup) = folder
+    End Function
 End Class
