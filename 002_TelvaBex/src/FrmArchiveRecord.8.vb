@@ -107,7 +107,7 @@ Partial Public Class FrmArchiveRecord
                     If groupName.Length > 255 OrElse groupName <> groupName.Trim() OrElse
                        {"*", "كل الملفات", "بدون مجموعة"}.Contains(groupName) Then Continue For
                     Try
-                        Await Task.Run(Sub() ArchiveGroupSave("0", groupName, 1, 1, False))
+                        Await Task.Run(Sub() archiveStore.ChangeGroup("Create", "", groupName, Nothing))
                     Catch ex As Exception
                         legacyInsertFailed = True
                     End Try
@@ -125,7 +125,7 @@ Partial Public Class FrmArchiveRecord
             Dim groupHierarchy = Await Task.Run(Function() LoadArchiveGroups())
             groupParents = groupHierarchy.AsEnumerable().ToDictionary(
                 Function(row) CStr(row("GroupName")),
-                Function(row) CString(row("ParentName")),
+                Function(row) Convert.ToString(row("ParentGroupName")),
                 StringComparer.Ordinal)
             ' Unregistered entry group names are kept so their files stay reachable.
             groupNames = groupParents.Keys.Union(entryGroupNames).OrderBy(Function(name) name, FolderNameComparer).ToList()

@@ -55,4 +55,30 @@ Partial Public Class FrmArchiveRecord
             ShowError(ex)
         End Try
     End Sub
+
+    ''' <summary>How many times the first group read is tried before LoadGroupsAsync falls back.</summary>
+    Private Const groupRetries As Integer = 3
+
+    ''' <summary>
+    ''' The record's folders (GroupID, GroupName, ParentGroupName, Version), for the service when
+    ''' the window archives one.
+    ''' </summary>
+    Private Function LoadArchiveGroups() As DataTable
+        Return archiveStore.ReadGroups(If(serviceArchiveEnabled, scopedService.MedicalServiceID, Guid.Empty))
+    End Function
+
+    ''' <summary>
+    ''' Reads the folders, trying again after a database failure until attempts run out; the last
+    ''' failure is thrown.
+    ''' </summary>
+    Private Function LoadArchiveGroupsWithRetry(attempts As Integer) As DataTable
+        For attempt = 1 To attempts - 1
+            Try
+                Return LoadArchiveGroups()
+            Catch ex As System.Data.SqlClient.SqlException
+                Threading.Thread.Sleep(200 * attempt)
+            End Try
+        Next
+        Return LoadArchiveGroups()
+    End Function
 End Class
