@@ -41,7 +41,7 @@ Partial Public Class FrmScanner
 
     Private Async Function LoadGroupsAsync() As Task
         Try
-            Dim groups = Await Task.Run(Function() GetGroupTable())
+            Dim groups = Await Task.Run(Function() GetGroupInfoTable())
             groupNames = groups.AsEnumerable().Select(Function(row) row("Name").ToString().Trim()).ToList()
             Dim existingFiles = entries.Select(Function(entry_) VelratoArchiveGroups.Normalize(entry_.FileGroup)).Where(Function(name) VelratoArchiveGroups.IsNameValid(name)).Distinct().ToList()
             If CanWrite() Then
@@ -56,12 +56,12 @@ Partial Public Class FrmScanner
                     ' groupsReady False.
                     Dim failed As Boolean
                     Try
-                        Await Task.Run(Sub() RegisterGroupInDatabase(name, String.Empty, String.Empty, False))
+                        Await Task.Run(Sub() archiveStore.ChangeGroup("Create", "", name, Nothing))
                     Catch ex As Exception
                         failed = True
                     End Try
                     If failed Then
-                        Dim existingGroups = Await Task.Run(Function() GetGroupTable())
+                        Dim existingGroups = Await Task.Run(Function() GetGroupInfoTable())
                         If Not existingGroups.AsEnumerable().Any(Function(row) row("Name").ToString().Trim() = name) Then
                             Throw New InvalidOperationException("تعذر تسجيل المجموعة القديمة: " & name)
                         End If

@@ -37,4 +37,19 @@ Partial Public Class FrmScanner
     Private Function ArchiveMatch(entry As SilaArchiveEntry, folder As String) As Boolean
         Return VelratoArchiveGroups.Normalize(entry.FileGroup) = folder
     End Function
+
+    ''' <summary>
+    ''' The record's folders as Name and Parent ("" for a top-level folder), for the service when
+    ''' the window archives one.
+    ''' </summary>
+    Private Function GetGroupInfoTable() As DataTable
+        Dim groups = archiveStore.ReadGroups(If(serviceArchiveEnabled, scopedService.MedicalServiceID, Guid.Empty))
+        Dim info As New DataTable()
+        info.Columns.Add("Name", GetType(String))
+        info.Columns.Add("Parent", GetType(String))
+        For Each row As DataRow In groups.Rows
+            info.Rows.Add(Convert.ToString(row("GroupName")), Convert.ToString(row("ParentGroupName")))
+        Next
+        Return info
+    End Function
 End Class
