@@ -44,7 +44,7 @@ Partial Public Class FrmArchiveRecord
                             End If
                         End Using
                     End If
-                    Await Task.Run(Sub() entry.PrepareContent())
+                    Await Task.Run(Sub() SaveEntry(entry))
                     Await QueuePreparationAsync(entry, Nothing)
                     If serviceArchiveEnabled Then RememberServiceFile(entry)
                     ' A history-logging failure only updates the status label; the file still

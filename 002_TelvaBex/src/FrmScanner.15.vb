@@ -52,7 +52,7 @@ Partial Public Class FrmScanner
                             End If
                         End Using
                     End If
-                    Await Task.Run(Sub() PrepareEntryContent(entry))
+                    Await Task.Run(Sub() SaveEntry(entry))
                     Await QueuePreparationAsync(entry, Nothing)
                     If serviceArchiveEnabled Then RememberServiceFile(entry)
                     ' A history logging failure only sets the status and does not mark the entry
