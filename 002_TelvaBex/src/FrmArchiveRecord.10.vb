@@ -41,9 +41,9 @@ Partial Public Class FrmArchiveRecord
         If row Is Nothing OrElse noteBusy Then Return
         If sender Is NoteHistory Then
             Try
-                Dim table = Await Task.Run(Function() NoteRows(reviewFile))
+                Dim table = Await Task.Run(Function() reviewStore.ReadNotes(reviewFile, True))
                 Dim text = String.Join(Environment.NewLine & Environment.NewLine,
-                                       table.AsEnumerable().Where(Function(x) Equals(x("NoteGroupID"), row("NoteGroupID")) AndAlso Not x.IsNull("Body")).Select(Function(x) CStr(x("Body"))))
+                                       table.AsEnumerable().Where(Function(x) Equals(x("NoteID"), row("NoteID")) AndAlso Not x.IsNull("Body")).Select(Function(x) CStr(x("Body"))))
                 XtraMessageBox.Show(text, "تاريخ الملاحظة", MessageBoxButtons.OK)
             Catch ex As Exception
                 ShowError(ex)
@@ -130,7 +130,7 @@ Partial Public Class FrmArchiveRecord
             Dim revisionTable = Await Task.Run(Function() reviewStore.ReadRevisions(entry.IDNumber))
             Dim base = ""
             ResolveRevision(entry, RevisionChoice(entry, revisionTable), revisionTable, base)
-            Dim baseFile = Await Task.Run(Function() Bytes(entry))
+            Dim baseFile = Await Task.Run(Function() MaterializeOriginal(entry))
             ' PDF stays .pdf, .tif and .tiff become .tif, and other images become .png, so
             ' "scan.JPG" becomes "scan.png".
             Dim name = Path.GetFileNameWithoutExtension(entry.FileName) & If(extension = ".pdf", ".pdf", If(extension = ".tif" OrElse extension = ".tiff", ".tif", ".png"))

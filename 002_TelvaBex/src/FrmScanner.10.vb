@@ -57,7 +57,7 @@ Partial Public Class FrmScanner
             Dim revisions As DataTable = Await Task.Run(Function() reviewStore.ReadRevisions(original.IDNumber))
             Dim note As String = ""
             ResolveRevision(original, RevisionChoice(original, revisions), revisions, note)
-            Dim sourceCopy As String = Await Task.Run(Function() archiveStore.StagePreview(original.IDNumber))
+            Dim sourceCopy As String = Await Task.Run(Function() MaterializeOriginal(original))
             ' PDFs stay .pdf, .tif and .tiff become .tif, and other images become .png. For
             ' example, "scan.jpeg" becomes "scan.png".
             Dim targetName = Path.GetFileNameWithoutExtension(original.FileName) & If(extension = ".pdf", ".pdf", If(extension = ".tif" OrElse extension = ".tiff", ".tif", ".png"))
