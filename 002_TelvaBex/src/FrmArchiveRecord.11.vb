@@ -16,9 +16,7 @@ Partial Public Class FrmArchiveRecord
                 Throw New IOException("الإصدار الناتج يتجاوز حد حجم الأرشيف؛ لم يتم تغيير الأصل.")
             End If
             Await Task.Run(Sub()
-                               ModVelratoInitialization.EnsureProviderFactoriesRegistered()
-                               Dim archiveSQL As New VelratoArchiveSQL()
-                               If Not archiveSQL.SaveRevision(draft.Entry.IDNumber, draft.Parent, draft.Request, draft.Path, draft.Recipe, SessionKey) Then Throw New DataException("لم يُحفظ الإصدار الجديد.")
+                               reviewStore.SaveRevision(draft.Entry.IDNumber, draft.Request, draft.Parent, draft.Path, draft.Name, draft.Recipe, draft.Description)
                            End Sub)
             ' The draft is recorded as selected and removed from pending only after SaveRevision
             ' succeeds. On failure it stays pending for a retry.
@@ -41,7 +39,7 @@ Partial Public Class FrmArchiveRecord
             busy = False : ApplyAvailability()
         End Try
         If conflict Then
-            Dim updated As DataTable = Await Task.Run(Function() New VelratoArchiveSQL().ArchiveMetadata(draft.Entry.IDNumber))
+            Dim updated As DataTable = Await Task.Run(Function() reviewStore.ReadRevisions(draft.Entry.IDNumber))
             If XtraMessageBox.Show("حُفظ إصدار أحدث. مسودتك باقية. هل تريد جعل مسودتك إصدارًا جديدًا بعد الإصدار الأحدث؟ يمكنك اختيار لا لمراجعة المقارنة أولًا.", "تعارض الإصدارات", MessageBoxButtons.YesNo) = DialogResult.Yes Then
                 ' The draft is rebased onto the first metadata row, or onto Guid.Empty when there
                 ' are no rows. A fresh request Guid makes the retry a separate save request.
@@ -61,7 +59,7 @@ Partial Public Class FrmArchiveRecord
         Dim entry As SilaArchiveEntry = If(reviewReady AndAlso Not busy AndAlso currentEntry IsNot Nothing AndAlso currentEntry.IDNumber > 0, currentEntry, Nothing)
         If entry Is Nothing Then Return
         Try
-            Dim history As DataTable:history = Await Task.Run(Function() New VelratoArchiveSQL().ArchiveVersions(entry.IDNumber))
+            Dim history As DataTable:history = Await Task.Run(Function() reviewStore.ReadRevisions(entry.IDNumber))
             Dim currentRevision As Guid = If(history.Rows.Count = 0, Guid.Empty, CType(history.Rows(0)("RevisionID"), Guid))
             ' The dialog receives a copy, so nothing it does changes the history used below.
             Using versions As New FrmArchiveVersions(history.Copy(), Function(revision As Guid) ResolveRevision(entry, revision, history, ""))

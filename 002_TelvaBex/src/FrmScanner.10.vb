@@ -93,7 +93,7 @@ Partial Public Class FrmScanner
             If serviceArchiveEnabled AndAlso New FileInfo(draft.Path).Length > 52428800 Then Throw New IOException("الإصدار الناتج يتجاوز حد حجم الأرشيف؛ لم يتم تغيير الأصل.")
             ' The request ID stays on the draft, so a retry after an ordinary failure sends the
             ' same value.
-            Await Task.Run(Sub() draft.Request = archiveStore.SaveRevision(original.IDNumber, draft.Parent, draft.Provider, draft.Path, draft.Recipe, draft.Request, draft.Description))
+            Await Task.Run(Sub() reviewStore.SaveRevision(original.IDNumber, draft.Request, draft.Parent, draft.Path, draft.Name, draft.Recipe, draft.Description))
             selectedRevisions(original.IDNumber) = draft.Request
             pendingRevisions.Remove(original.IDNumber)
             notice = "حُفظ الإصدار الجديد — " & draft.Description
