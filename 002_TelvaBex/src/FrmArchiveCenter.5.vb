@@ -24,7 +24,7 @@ Partial Public Class FrmArchiveCenter
         Try
             Dim folderName = XtraInputBox.Show(Me, "اسم المجلد", "مجلد عام جديد", "")
             If String.IsNullOrWhiteSpace(folderName) Then Return
-            Await Task.Run(Function() store.CreateFolder(folderName, Nothing, SilaArchiveFolderRights.All))
+            Await Task.Run(Function() store.CreateFolder(0, folderName))
             Await ReloadTreeAsync()
         Catch ex As Exception
             ErrorMessage(ex)
