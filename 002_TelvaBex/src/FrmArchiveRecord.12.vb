@@ -40,11 +40,11 @@ Partial Public Class FrmArchiveRecord
             refreshed = Await Task.Run(AddressOf ReadEntries)
             If reviewReady Then
                 Try
-                    Dim revisions As DataTable = Await Task.Run(AddressOf CollectRevisions)
+                    Dim revisions As DataTable = Await Task.Run(AddressOf reviewStore.ReadHeads)
                     For Each row As DataRow In revisions.Rows
                         ' Revision rows with no matching entry are ignored; when one entry has
                         ' several rows, the last one wins.
-                        Dim match As SilaArchiveEntry = refreshed.FirstOrDefault(Function(item) item.IDNumber = CLng(row("ArchiveID")))
+                        Dim match As SilaArchiveEntry = refreshed.FirstOrDefault(Function(item) item.IDNumber = CLng(row("FileID")))
                         If match IsNot Nothing Then
                             match.ResolvedRevision = CType(row("RevisionID"), Guid)
                             match.RevisionNumber = CLng(row("VersionNumber"))
@@ -106,7 +106,7 @@ Partial Public Class FrmArchiveRecord
         End If
         Preview.ShowMessage("جارٍ تحميل " & entry.FileName & "…")
         Try
-            Dim request As New SilaArchivePreviewRequest With {.FileName = entry.FileName, .Caption = entry.RevisionCaption, .Materialize = Function() ReviewPath(entry)}
+            Dim request As New SilaArchivePreviewRequest With {.FileName = entry.FileName, .Caption = entry.RevisionCaption, .Materialize = Function() Materialize(entry)}
             If VelratoArchiveAudioPlayer.Supports(entry.FileType) Then request.AudioCaption = Function() entry.FileName
             Await Preview.ShowAsync(request)
         Catch ex As Exception

@@ -16,7 +16,7 @@ Partial Public Class FrmScanner
             Dim originalRevision = If(revisions.Rows.Count = 0, Guid.Empty, CType(revisions.Rows(0)("RevisionID"), Guid))
             ' The dialog gets a copy because the table is still needed below to look up the
             ' version label.
-            Using dialog As New FrmArchiveVersions(revisions.Copy(), Function(revisionID) ReadArchiveDescription(entry.IDNumber, revisionID))
+            Using dialog As New FrmArchiveVersions(revisions.Copy(), Function(revisionID) ResolveRevision(entry, revisionID, revisions, ""))
                 If dialog.ShowDialog(Me) <> DialogResult.OK Then Return
                 If dialog.RestoreSelected Then
                     Dim recipe As String = ""

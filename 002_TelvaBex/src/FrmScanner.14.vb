@@ -19,11 +19,11 @@ Partial Public Class FrmScanner
             Dim refreshed = Await Task.Run(Function() ReadEntries())
             If reviewReady Then
                 Try
-                    Dim revisions As DataTable = Await Task.Run(Function() ZaldaTorDatabase.GetRevisions())
+                    Dim revisions As DataTable = Await Task.Run(Function() reviewStore.ReadHeads())
                     For Each row As DataRow In revisions.Rows
                         ' Revision rows with no matching archive entry are ignored. If several
                         ' rows match one entry, the last row wins.
-                        Dim entry = refreshed.FirstOrDefault(Function(item) item.IDNumber = CLng(row("OriginalAttachmentID")))
+                        Dim entry = refreshed.FirstOrDefault(Function(item) item.IDNumber = CLng(row("FileID")))
                         If entry IsNot Nothing Then
                             entry.ResolvedRevision = DirectCast(row("RevisionID"), Guid)
                             entry.RevisionNumber = CLng(row("VersionNumber"))
