@@ -135,9 +135,9 @@ Partial Public Class FrmArchiveRecord
     Private Function FilterCenterFiles(rows As List(Of SilaArchiveEntry)) As List(Of SilaArchiveEntry)
         If centerStore Is Nothing Then Return rows
         Dim allowed = centerStore.AllowedRecordFiles(centerReference)
-        ' A file is kept only if the store allows its storage key and ID and it is not a license
+        ' A file is kept only if the store allows its ID for this reference and it is not a license
         ' document.
-        Return rows.Where(Function(item) allowed(SilaArchiveSourceRegistry.StorageKey(item.SourceKey, item.SheetName), item.IDNumber) AndAlso Not IsLicenseDocument(item)).ToList()
+        Return rows.Where(Function(item) allowed.Contains(item.IDNumber) AndAlso Not IsLicenseDocument(item)).ToList()
     End Function
     Private Shared Function CreateFolderNameComparer() As IComparer(Of String)
         Try
