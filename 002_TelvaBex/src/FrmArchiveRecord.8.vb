@@ -88,8 +88,7 @@ Partial Public Class FrmArchiveRecord
 
     Private Async Function FocusCenterFileAsync() As Task
         If centerReference Is Nothing OrElse centerReference.FileID <= 0 Then Return
-        Dim centerEntry = entries.FirstOrDefault(Function(entry) archiveId > 0 AndAlso
-                                                 entry.ArchiveId = archiveId AndAlso entry.IDNumber = centerReference.FileID)
+        Dim centerEntry = entries.FirstOrDefault(Function(entry) entry.IDNumber = centerReference.FileID)
         FocusArchiveEntry(centerEntry)
         Await PreviewEntryAsync(centerEntry)
     End Function
