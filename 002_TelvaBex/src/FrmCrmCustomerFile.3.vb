@@ -58,8 +58,8 @@ Partial Public Class FrmCrmCustomerFile
         ' When the menu closes, focus goes back to the grid and the selection handler runs again.
         ' The handler must accept Nothing for both arguments.
         AddHandler menu.Closed, Sub(s As Object, ev As System.Windows.Forms.ToolStripDropDownClosedEventArgs)
-                                    DataGridView1.Focus()
-                                    DataGridView1_SelectionChanged(Nothing, Nothing)
+                                    DealsGrid.Focus()
+                                    DealsView_FocusedRowChanged(Nothing, Nothing)
                                 End Sub
         menu.Show(BtnMore, New Point(0, BtnMore.Height))
     End Sub
