@@ -18,9 +18,7 @@ Partial Public Class FrmZaldaTorClient
             ' was selected at click time even if the selection changes.
             Dim ticketId = _selectedTicketId
             Dim attachment = Await Task.Run(
-                Function() _attachmentService.DownloadAttachment(
-                    New ZaldaTorAttachmentDownloadRequest(ticketId, attachmentId),
-                    CallingUserId),
+                Function() _transport.DownloadAttachment(ticketId, attachmentId),
                 _lifetimeCancellation.Token)
 
             ' The form may have been closed or the operation cancelled while the download ran.

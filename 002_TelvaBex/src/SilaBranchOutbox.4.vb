@@ -86,8 +86,9 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Try
                 ' The note is recorded before the transaction. If the update below matches no row,
                 ' the note stays recorded and the result is "not_held".
+                Dim note As New ecg With {.anse = ref, .ansf = releasedRequestId, .ansg = custodianNo, .ansh = New ecf With {.ansc = store, .ansd = family}}
                 store.CaptureWith(ReleaseNoteKind,
-                                  Function(sequence, releasedAt) BuildReleaseNoteJson(family, keyId, custodianNo, ref, sequence, releasedAt, branchId, identity.SeedStamp, releasedRequestId),
+                                  AddressOf note.ansi,
                                   requestId,
                                   custodianNo, branchId,
                                   DateTime.Now.ToString("yyyy-MM-dd", Inv), AppVersionText.Value)
