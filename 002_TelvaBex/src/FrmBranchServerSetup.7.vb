@@ -58,7 +58,7 @@ Partial Public Class FrmBranchServerSetup
                 Say("لم يتغير شيء.") : Return
             End If
             Dim oldReset = ResetOptions(companyDatabase)
-            Dim reset = Await RunAsync(Of VelratoBranchResetResult)("تُحفظ النسخة القديمة ثم تُزال…", Function(say) VelratoBranchServerMachine.Reset(oldReset, say))
+            Dim reset = Await RunAsync(Of VelratoBranchResetResult)("تُحفظ النسخة القديمة ثم تُزال…", Function(say) SilaBranchReset.Apply(oldReset, say))
             ' The profile is dropped right after the reset, so it stays cleared even if the unlink
             ' below fails.
             _profile = Nothing

@@ -182,14 +182,7 @@ Partial Public Class FrmZaldaTorClient
 
             Dim attached = Await ExecuteDetailActionAsync(
                 Sub()
-                    SupportAttachmentService.Attach(
-                        ticketId:=ticketId,
-                        fileName:=fileName,
-                        content:=content,
-                        actor:=_currentUser,
-                        expectedRowVersion:=rowVersion,
-                        kind:=attachmentKind,
-                        observer:=reservation)
+                    _transport.AddAttachment(ticketId, reservation, fileName, content, attachmentKind, rowVersion)
                 End Sub,
                 ticketId)
             If attached Then

@@ -136,7 +136,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
         Private Sub ProcessCard(ByVal row As Row)
             ' First throws if no spec matches the family, so every queued family must have a
             ' CardSpecs entry.
-            Dim spec = CardSpecs.First(Function(s) Zs(s.Family) = row.Family)
+            Dim spec = CardSpecs.First(Function(s) s.Family = row.Family)
             Dim ceiling = If(row.Family = "A", _treeMark, _itemMark)
             ' Keys at or below the mark existed before the session and are sent as updates; a
             ' negative mark makes every key a create.
