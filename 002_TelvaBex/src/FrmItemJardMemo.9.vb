@@ -207,7 +207,7 @@ Partial Public Class FrmItemJardMemo
     End Sub
 
     Private Async Sub FrmItemJardMemo_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        SilaDocumentStateMark.Attach(Me, GridControl1, LblTitel, New Control() {DeletedDocumentLable})
+        VelratoDocumentStateMark.Attach(Me, GridControl1, LblTitel, New Control() {DeletedDocumentLable})
         VelratoDocumentClassificationBinding.Attach(Me, ClassificationEditor,
             Function() New VelratoDocumentClassificationIdentity("countmemo", CLng(TelvaBexModule.OBJ.ToDec(SessionID.Text, Nothing)), 0),
             Function() If(CurrentSessionDeleted, "المستند محذوف.", ""),

@@ -106,8 +106,7 @@ Partial Public Class SilaDataAccess
                                 wide("DocumentNo") = SilaBranchNumbering.FamilyNumber(
                                     con, tran, "WO",
                                     Function()
-                                        SQL = "SELECT TOP(300) DocumentNo FROM dbo.TblGarmetraAmal WHERE DocumentType=7777 ORDER BY GarmetraAmalID DESC"
-                                        Return SQL
+                                        Return SilaTreeNumbering.GetNextSerial(Convert.ToString(SilaOrderWorkflowSql.Scalar(con, tran, "SELECT TOP(300) DocumentNo FROM dbo.TblGarmetraAmal WHERE DocumentType=7777 ORDER BY GarmetraAmalID DESC"), CultureInfo.InvariantCulture).Trim())
                                     End Function,
                                     "SELECT TOP(300) DocumentNo FROM dbo.TblGarmetraAmal WHERE DocumentType=7777 ORDER BY GarmetraAmalID DESC", 0L)
                                 ' If numbering yields nothing, the reserved number is used as

@@ -4,6 +4,11 @@ Imports System.Data.SqlClient
 ' call on a pool thread, so the form stays responsive while the database answers.
 Partial Public Class SilaDataAccess
 
+    ' The cultures of the thread that made this data access; its writes build and parse their SQL
+    ' values under them, also on pool threads.
+    Private ReadOnly CulterInfo As Globalization.CultureInfo = Globalization.CultureInfo.CurrentCulture
+    Private ReadOnly CulterUIInfo As Globalization.CultureInfo = Globalization.CultureInfo.CurrentUICulture
+
     Public Function GetDataTableAsync(ByVal query As String) As Task(Of DataTable)
         Return Task.Run(Function() GetDataTable(query))
     End Function

@@ -163,7 +163,7 @@ Partial Public Class SilaDataAccess
                                                     flushStarted, snapshotUnavailable)
 
                 ' نجحت الترحيل هنا ويمكن ترك الباك داتيد الثاني يعمل. أي إخفاق لاحق لا يمنع الفاتورة.
-                Try : PrivaFen.MainLibalary.SilaBackdatedCostReplay.NotifySaved(SQLconn.ConnectionString, invoice, sheet, Math.Max(0, VelratoWorkspaceAuthorizationService.CurrentUserNumber())) : Catch : End Try
+                Try : SilaBackdatedCostReplay.NotifySaved(SQLconn.ConnectionString, invoice, sheet, Math.Max(0, VelratoWorkspaceAuthorizationService.CurrentUserNumber())) : Catch : End Try
                 ' NotifySaved runs only after a successful commit. Any error it raises is
                 ' swallowed, so it cannot fail an invoice that is already posted.
                 Exit Do

@@ -1067,6 +1067,10 @@ Public NotInheritable Class VelratoOrderDocumentFactory
 
 #Region "أدوات مساعدة"
 
+    Private Shared Function ToLong(ByVal value As Object) As Long
+        Return SilaOrderWorkflowSql.ToLong(value)
+    End Function
+
     Private Shared Function Cell(ByVal row As DataRow, ByVal column As String) As Object
         ' A null row or missing column reads as DBNull.
         If row Is Nothing OrElse Not row.Table.Columns.Contains(column) Then Return DBNull.Value
