@@ -349,7 +349,7 @@ Partial Public Class SilaDataAccess
     End Function
 
     ''' <summary>
-    ''' The text format of fieldAndValue is whatever AddFieldAndValue accepts.
+    ''' The text format of fieldAndValue is whatever ApplyLegacyFieldAndValuePairs accepts.
     ''' </summary>
     Friend Function AddNewRowWithIdentityCached(tableName As String, identityColumn As String, saveUser As Long, fieldAndValue As String) As VelratoIdentityInsertResult
         If fieldAndValue Is Nothing Then
@@ -360,7 +360,7 @@ Partial Public Class SilaDataAccess
             tableName,
             identityColumn,
             saveUser,
-            Sub(row) AddFieldAndValue(row, fieldAndValue),
+            Sub(row) ApplyLegacyFieldAndValuePairs(row, fieldAndValue),
             0,
             0)
     End Function
@@ -375,7 +375,7 @@ Partial Public Class SilaDataAccess
             tableName,
             identityColumn,
             saveUser,
-            Sub(row) AddFieldValues(row, snapshot),
+            Sub(row) ApplyFieldValues(row, snapshot),
             0,
             0)
     End Function

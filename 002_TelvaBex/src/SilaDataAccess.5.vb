@@ -133,7 +133,7 @@ Partial Public Class SilaDataAccess
             Using movement = CreateLegacyInsertTable(schema)
                 Dim row = movement.NewRow()
                 If request.PurchaseItemFields IsNot Nothing Then
-                    PrivaFen.MainLibalary.OsamaLibalary.ApplyFieldValues(
+                    PrivaFen.MainLibalary.EvnolorLibalary.ApplyFieldValues(
                         row, request.PurchaseItemFields)
                 Else
                     ApplyLegacyFieldAndValuePairs(row, request.PurchaseItemValues)

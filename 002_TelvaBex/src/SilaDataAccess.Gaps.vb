@@ -127,4 +127,24 @@ Partial Public Class SilaDataAccess
         DevExpress.XtraEditors.XtraMessageBox.Show(message, title)
     End Sub
 
+    ' The warming form of GetCachedLegacyInsertSchema: a table's insert schema not yet cached is read
+    ' and cached under the same key the inserts use; a failed read reaches the caller.
+    Private Function GetCachedLegacyInsertSchema(ByVal tableName As String, ByVal cancellationToken As Threading.CancellationToken) As DataTable
+        cancellationToken.ThrowIfCancellationRequested()
+        Dim connectionString As String = SQLconn.ConnectionString
+        Dim cacheKey As String = connectionString & vbNullChar & tableName.ToUpperInvariant()
+        Dim schema As DataTable = GetCachedLegacyInsertSchema(cacheKey)
+        If schema IsNot Nothing Then Return schema
+        Using conn As New SqlConnection(connectionString)
+            conn.Open()
+            Using command As New SqlClient.SqlCommand("SELECT TOP(0) * FROM " & QuoteSqlIdentifierPath(tableName), conn)
+                Using reader = command.ExecuteReader(CommandBehavior.SchemaOnly Or CommandBehavior.KeyInfo)
+                    schema = reader.GetSchemaTable()
+                End Using
+            End Using
+        End Using
+        If schema IsNot Nothing AndAlso schema.Rows.Count > 0 Then CacheLegacyInsertSchema(cacheKey, schema)
+        Return schema
+    End Function
+
 End Class

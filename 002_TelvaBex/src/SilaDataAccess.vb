@@ -33,7 +33,7 @@ Partial Public Class SilaDataAccess
             ' Keys and accounts are predicted before the connection opens. The predicted accounts
             ' are added to the caller's upfrontAccounts set, which is changed in place.
             Dim preview = ReadInvoiceJournalKeysWithRetry(
-                Function() PredictInvoiceJournalKeysForCommit(invoice, sheet))
+                Function() ReadInvoiceJournalKeys(SQLconn.ConnectionString, invoice, sheet))
             upKeys = preview.Items
             upfrontAccounts.UnionWith(preview.Accounts)
         End If

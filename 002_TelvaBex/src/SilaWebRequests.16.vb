@@ -62,9 +62,9 @@ Partial Public NotInheritable Class SilaWebRequests
             .ShiftID = OpenShift(c, tx, user, Nothing)
         }
         Dim rights = AccountTxnRightsOf(c, tx, user)
-        Dim result As SilaAccountTxnService.Result = Nothing
+        Dim result As SilaAccountTxnResult = Nothing
         RunAsWebUser(c, tx, user, connectionString,
-            Sub() result = SilaAccountTxnService.Compose(c, tx, payload, rights),
+            Sub() result = SilaAccountTransactionService.ConfirmRowWithin(c, tx, connectionString, payload, user.UserNo, dims.BranchID, rights),
             "WEB_ACCTXN_REFUSED")
         ' result stays Nothing if the composing delegate never assigns it, so this is refused as
         ' well.
