@@ -36,7 +36,7 @@ Partial Public Class FrmItem
 
             ' The preview is built off the UI thread from the captured connection string, not the
             ' live connection.
-            Dim previewData As DataTable = Await Task.Run(Function() BuildItemCostRepairPreview(connectionString, costAsSarShra))
+            Dim previewData As DataTable = Await Task.Run(Function() SilaItemCostService.LoadRepairPreview(connectionString, costAsSarShra))
 
             Try
                 SplashScreenManager.CloseDefaultWaitForm()
@@ -77,7 +77,7 @@ Partial Public Class FrmItem
             ' The history entry is captured before applying. Its description is filled in and
             ' published only after a nonzero update count is known.
             Dim historyEntry As VelratoUserHistoryBatchEntry = TelvaBexModule.CaptureUserHistoryEntry(0L, 0L, "تصحيح تكلفة الأصناف", "تصحيح تكلفة الأصناف بعد المعاينة")
-            Dim result As SilaItemCostRepairResult = Await Task.Run(Function() ApplyItemCostRepair(connectionString, costAsSarShra, previewData))
+            Dim result As SilaItemCostRepairResult = Await Task.Run(Function() SilaItemCostService.ApplyRepair(connectionString, previewData, costAsSarShra))
 
             Try
                 SplashScreenManager.CloseDefaultWaitForm()
