@@ -336,7 +336,7 @@ Partial Public Class SilaDataAccess
     End Sub
 
     Public Function AddNewRowAsync(ByVal tableName As String, ByVal fieldAndValue As String) As Task(Of String)
-        Return AddFieldRowCoreAsync(tableName, Sub(target) ModPerformance.SetDictionaryFieldValues(target, EvnolorLibalary.SnapshotFieldValues(EvnolorLibalary.ParseLegacyFieldValues(fieldAndValue))))
+        Return AddFieldRowCoreAsync(tableName, Sub(target) EvnolorLibalary.ApplyFieldValues(target, EvnolorLibalary.SnapshotFieldValues(EvnolorLibalary.ParseLegacyFieldValues(fieldAndValue))))
     End Function
 
     Public Function AddFieldRow(ByVal tableName As String, ByVal values As IEnumerable(Of KeyValuePair(Of String, Object))) As String
@@ -348,7 +348,7 @@ Partial Public Class SilaDataAccess
 
     Public Function AddFieldRowAsync(ByVal tableName As String, ByVal values As IEnumerable(Of KeyValuePair(Of String, Object))) As Task(Of String)
         Dim captured = EvnolorLibalary.SnapshotFieldValues(values)
-        Return AddFieldRowCoreAsync(tableName, Sub(target) ModPerformance.SetDictionaryFieldValues(target, captured))
+        Return AddFieldRowCoreAsync(tableName, Sub(target) EvnolorLibalary.ApplyFieldValues(target, captured))
     End Function
 
     ''' <summary>
