@@ -106,8 +106,7 @@ Partial Public Class SilaDataAccess
                                 wide("DocumentNo") = SilaBranchNumbering.FamilyNumber(
                                     con, tran, "WO",
                                     Function()
-                                        SQL = "SELECT TOP(300) DocumentNo FROM dbo.TblGarmetraAmal WHERE DocumentType=7777 ORDER BY GarmetraAmalID DESC"
-                                        Return SQL
+                                        Return SilaTreeNumbering.GetNextSerial(Convert.ToString(SilaOrderWorkflowSql.Scalar(con, tran, "SELECT TOP(300) DocumentNo FROM dbo.TblGarmetraAmal WHERE DocumentType=7777 ORDER BY GarmetraAmalID DESC"), CultureInfo.InvariantCulture).Trim())
                                     End Function,
                                     "SELECT TOP(300) DocumentNo FROM dbo.TblGarmetraAmal WHERE DocumentType=7777 ORDER BY GarmetraAmalID DESC", 0L)
                                 ' If numbering yields nothing, the reserved number is used as
@@ -350,7 +349,7 @@ Partial Public Class SilaDataAccess
     End Function
 
     ''' <summary>
-    ''' The text format of fieldAndValue is whatever AddFieldAndValue accepts.
+    ''' The text format of fieldAndValue is whatever ApplyLegacyFieldAndValuePairs accepts.
     ''' </summary>
     Friend Function AddNewRowWithIdentityCached(tableName As String, identityColumn As String, saveUser As Long, fieldAndValue As String) As VelratoIdentityInsertResult
         If fieldAndValue Is Nothing Then
@@ -361,7 +360,7 @@ Partial Public Class SilaDataAccess
             tableName,
             identityColumn,
             saveUser,
-            Sub(row) AddFieldAndValue(row, fieldAndValue),
+            Sub(row) ApplyLegacyFieldAndValuePairs(row, fieldAndValue),
             0,
             0)
     End Function
@@ -376,7 +375,7 @@ Partial Public Class SilaDataAccess
             tableName,
             identityColumn,
             saveUser,
-            Sub(row) AddFieldValues(row, snapshot),
+            Sub(row) ApplyFieldValues(row, snapshot),
             0,
             0)
     End Function

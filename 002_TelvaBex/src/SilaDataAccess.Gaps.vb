@@ -4,6 +4,11 @@ Imports System.Data.SqlClient
 ' call on a pool thread, so the form stays responsive while the database answers.
 Partial Public Class SilaDataAccess
 
+    ' The cultures of the thread that made this data access; its writes build and parse their SQL
+    ' values under them, also on pool threads.
+    Private ReadOnly CulterInfo As Globalization.CultureInfo = Globalization.CultureInfo.CurrentCulture
+    Private ReadOnly CulterUIInfo As Globalization.CultureInfo = Globalization.CultureInfo.CurrentUICulture
+
     Public Function GetDataTableAsync(ByVal query As String) As Task(Of DataTable)
         Return Task.Run(Function() GetDataTable(query))
     End Function
@@ -121,5 +126,25 @@ Partial Public Class SilaDataAccess
     Public Sub Msg(ByVal message As String, ByVal title As String)
         DevExpress.XtraEditors.XtraMessageBox.Show(message, title)
     End Sub
+
+    ' The warming form of GetCachedLegacyInsertSchema: a table's insert schema not yet cached is read
+    ' and cached under the same key the inserts use; a failed read reaches the caller.
+    Private Function GetCachedLegacyInsertSchema(ByVal tableName As String, ByVal cancellationToken As Threading.CancellationToken) As DataTable
+        cancellationToken.ThrowIfCancellationRequested()
+        Dim connectionString As String = SQLconn.ConnectionString
+        Dim cacheKey As String = connectionString & vbNullChar & tableName.ToUpperInvariant()
+        Dim schema As DataTable = GetCachedLegacyInsertSchema(cacheKey)
+        If schema IsNot Nothing Then Return schema
+        Using conn As New SqlConnection(connectionString)
+            conn.Open()
+            Using command As New SqlClient.SqlCommand("SELECT TOP(0) * FROM " & QuoteSqlIdentifierPath(tableName), conn)
+                Using reader = command.ExecuteReader(CommandBehavior.SchemaOnly Or CommandBehavior.KeyInfo)
+                    schema = reader.GetSchemaTable()
+                End Using
+            End Using
+        End Using
+        If schema IsNot Nothing AndAlso schema.Rows.Count > 0 Then CacheLegacyInsertSchema(cacheKey, schema)
+        Return schema
+    End Function
 
 End Class
