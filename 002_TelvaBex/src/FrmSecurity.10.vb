@@ -163,7 +163,7 @@ Partial Public Class FrmSecurity
         ' is counted once.
         Return SilaPermissionCatalog.All.
             Select(Function(item) item.PermissionKey).
-            Where(Function(key) Not managedKeys.ContainsKey(key)).
+            Where(Function(key) Not managedKeys.Contains(key)).
             Distinct(StringComparer.OrdinalIgnoreCase).
             ToList()
     End Function

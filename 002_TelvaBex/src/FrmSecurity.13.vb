@@ -146,7 +146,7 @@ Partial Public Class FrmSecurity
         Dim result As New List(Of Integer)
         If String.IsNullOrWhiteSpace(moduleKey) OrElse String.Equals(moduleKey, "additional", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(moduleKey, "general", StringComparison.OrdinalIgnoreCase) OrElse PermissionTreeData Is Nothing Then Return result
         Dim departmentModuleKey = VelratoWorkspaceAuthorizationService.PermissionV2ModuleKey(moduleKey)
-        Dim layout = PermissionWorkbenchLayout.FirstOrDefault(Function(item) item.ModuleKey = moduleKey)
+        Dim layout = PermissionWorkbenchLayout.FirstOrDefault(Function(item) item.Key = moduleKey)
         Dim sourcePages As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         If layout IsNot Nothing Then
             sourcePages.Add(layout.SourcePageName)

@@ -56,7 +56,7 @@ Partial Public Class FrmSecurity
                 End If
             Next
             Dim visibleEntries = allFunctions.Where(
-                Function(entry) searchWords.Length = 0 OrElse searchWords.All(Function(word) entry.SearchNorm.Contains(word))).
+                Function(entry) searchWords.Length = 0 OrElse searchWords.All(Function(word) entry.SearchText.Contains(word))).
                 OrderBy(Function(entry) If(entry.IsApplication, -1, 0)).ToList()
             PermissionFunctions.DataSource = visibleEntries
             If selectedEntry IsNot Nothing Then
@@ -288,7 +288,7 @@ Partial Public Class FrmSecurity
             Next
             If allowed Then
                 CaptureWorkbenchGrantIntent(PermissionWorkbenchEntries.Where(
-                    Function(item) Not item.IsApplication AndAlso item.Key = department.Key).
+                    Function(item) Not item.IsApplication AndAlso item.ModuleKey = department.Key).
                     SelectMany(Function(entry) entry.PermissionIDs).Concat(department.RequirementIDs))
             End If
             UpdatePermissionV2Counters()

@@ -116,7 +116,7 @@ Partial Public Class FrmSecurity
 
             ' Definitions keep their list order within a group. A definition whose GroupKey
             ' matches no group key gets no row.
-            Dim groupDefinitions As List(Of ProgrammaticPermissionDefinition) = definitions.Where(Function(x) x.GroupKey = group.Key).ToList()
+            Dim groupDefinitions As List(Of ProgrammaticPermissionDefinition) = definitions.Where(Function(x) x.GroupKey = group.GroupKey).ToList()
             ' Groups with no definitions produce no empty header row.
             If groupDefinitions.Count = 0 Then Continue For
 

@@ -229,7 +229,7 @@ Partial Public Class FrmSecurity
 
             For Each group In ProgrammaticPermissionGroups()
                 Dim groupFields = ProgrammaticPermissionDefinitions().
-                    Where(Function(item) item.ScopeTag = group.ScopeTag AndAlso item.Category = group.Category).
+                    Where(Function(item) item.ScopeTag = group.ScopeTag AndAlso item.GroupKey = group.GroupKey).
                     ToList()
                 If groupFields.Count <> 0 Then
                     Dim compatibilityProgrammaticGroupId = AddPermissionRow(nextID, compatibilityRootId, String.Empty, group.Caption,

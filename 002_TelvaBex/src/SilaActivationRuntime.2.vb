@@ -51,7 +51,7 @@ Partial Public Module SilaActivationRuntime
                                            ' licence already holds the new code.
                                            SaveModernLicenseStateCore(replacementState, intent.Code, previousCode, currentFingerprint, True, True)
                                            If plan.Discovery.Work.Route = SilaLicenseRoute.Grouped Then
-                                               Dim releasedOwner As VelratoCompanyBusinessIdentity = LicenseSession.ReleaseGroupedCompany(plan.Discovery, intent.PreviousBusinessId, AddressOf VelratoCompanyBusinessRegistry.ReleaseGroupedBusiness, True)
+                                               Dim releasedOwner As SilaLicenseWork = LicenseSession.ReleaseGroupedCompany(plan.Discovery, intent.PreviousBusinessId, AddressOf VelratoCompanyBusinessRegistry.ReleaseGroupedBusiness, True)
                                                ' Throwing here skips AcceptSavedReplacement, so in
                                                ' the grouped route the reset store accepts the
                                                ' replacement only after the previous business has

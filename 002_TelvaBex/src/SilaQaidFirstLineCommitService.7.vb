@@ -31,7 +31,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
                                            End Function
                     Dim result = ExecuteOpeningWithin(request, source, currencyMode, defaultCurrency, defaultCost, proposal, connection, transaction,
                                                     AddressOf authority.AllowsNewManual, AddressOf authority.AllowsNewStoredManual,
-                                                    Function(line) authority.AllowsLine(connection, transaction, line), sourceAuthorized)
+                                                    Function(line) authority.AllowsCopyLine(connection, transaction, request.DocumentType, request.SaveUser, line), sourceAuthorized)
                     ' Returning here without Commit leaves the transaction to be disposed, and
                     ' disposing an uncommitted SqlTransaction rolls back every write made inside
                     ' it.

@@ -254,7 +254,8 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         End If
         Return ExecuteCopyManualWithin(sourceQaid, sourceSheet, sourceDocument, request, connection, transaction,
             AddressOf authority.Allows, AddressOf authority.AllowsNewManual,
-            AddressOf authority.AllowsNewStoredManual, AddressOf authority.Allows)
+            AddressOf authority.AllowsNewStoredManual,
+            Function(c, t, line) authority.AllowsCopyLine(c, t, request.DocumentType, request.SaveUser, line))
     End Function
 
     Private Shared Function ExecuteCopyManualWithin(

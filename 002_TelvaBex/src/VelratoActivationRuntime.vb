@@ -153,7 +153,7 @@ Partial Public Module SilaActivationRuntime
             ' leaves allowed False while still returning True.
             If result.Allowed AndAlso result.DeviceLease IsNot Nothing Then
                 allowed = result.DeviceLease.DeviceTerms.Features.Any(
-                    Function(feature) String.Equals(feature.Name, permissionTag, StringComparison.OrdinalIgnoreCase))
+                    Function(feature) String.Equals(feature.LegacyPermissionTitle, permissionTag, StringComparison.OrdinalIgnoreCase))
             End If
             Return True
         End SyncLock
@@ -385,7 +385,8 @@ Partial Public Module SilaActivationRuntime
                 Return InitializeCloudEntitlement()
             End If
             If CanUseLegacy() Then
-                Return LegacyEntry(Function() EnsureLocalLicenseInitializedLegacy(forceReload, checkpoint))
+                Dim legacy As New dti With {.showFailureDialog = forceReload, .recordClockCheckpoint = checkpoint}
+                Return LegacyEntry(Function() legacy.Run())
             End If
             Dim result = LicenseSession.Evaluate(If(work, CaptureLicenseWork()))
             If checkpoint AndAlso result.Allowed Then
