@@ -24,4 +24,14 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
     Private Shared Function IsDecisionRecord(record As SilaPermissionPriorMetadata, roleInstance As String) As Boolean
         Return record.Kind = "FK" AndAlso record.PrincipalType = 1 AndAlso record.Fields("r") = roleInstance
     End Function
+
+    ' A row's number or text by column name: an empty cell reads as 0 or "", a missing column
+    ' throws, so no check is made on a value that was not read.
+    Private Shared Function ReadLong(row As DataRow, column As String) As Long
+        Return If(row.IsNull(column), 0L, Convert.ToInt64(row(column), CultureInfo.InvariantCulture))
+    End Function
+
+    Private Shared Function ReadText(row As DataRow, column As String) As String
+        Return If(row.IsNull(column), String.Empty, Convert.ToString(row(column), CultureInfo.InvariantCulture))
+    End Function
 End Class

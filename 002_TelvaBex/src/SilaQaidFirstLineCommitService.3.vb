@@ -82,20 +82,34 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
     Friend Function SaveCashSettlement(proposal As SilaCashSettlementProposal) As SilaQaidBatchCommitResult
         Dim actor = SilaQaidDocumentCommandService.CurrentAuthority.TryCapture()
         If actor Is Nothing OrElse proposal Is Nothing OrElse proposal.Header Is Nothing OrElse proposal.Header.SaveUser <> actor.Actor Then Return SilaQaidBatchCommitResult.Failure(-1, "AUTHORITY_NOT_AVAILABLE", "", "")
+        ' The settlement's checks are the authority's own: card or cash keys, with "Approve" taken
+        ' as a new settlement for the record's sheet, as in PostCashSettlementWithin.
+        Dim createNew As Func(Of SqlConnection, SqlTransaction, Long, Long, Boolean) = Function(c, t, sheet, owner) actor.AllowsNewCashSettlement(c, t, sheet, owner, proposal.Card)
+        Dim storedNewManual As Func(Of SqlConnection, SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean) =
+            Function(c, t, r, a) If(String.Equals(a, "Approve", StringComparison.OrdinalIgnoreCase),
+                                    actor.AllowsNewCashSettlement(c, t, If(r Is Nothing, proposal.Header.DocumentType, r.SheetID), actor.Actor, proposal.Card),
+                                    actor.AllowsCashSettlement(c, t, r, a, proposal.Card))
         Dim outcomeUnknown As Boolean = False, frozenSuccess As Boolean = False, frozen As SilaQaidBatchCommitResult = Nothing
         Try
             Using conn As New SqlConnection(_connectionString)
                 conn.Open()
                 ' This check also runs before the transaction, so a failure returns without
                 ' starting one. It is repeated inside the transaction at 158.
-                Dim err = CheckNewManual(conn, Nothing, proposal.Header.DocumentType, actor.Actor, AddressOf CreateNew)
+                Dim err = CheckNewManual(conn, Nothing, proposal.Header.DocumentType, actor.Actor, createNew)
                 If err <> "" Then Return SilaQaidBatchCommitResult.Failure(-1, err, "", "")
                 Dim number = EnsureNumberAllocator(conn)
                 If number <> "" Then Return SilaQaidBatchCommitResult.Failure(-1, "NUMBER_ALLOCATOR_UNAVAILABLE", number, "")
                 Dim refreshed As Boolean = False
                 Do
                     Using tr = conn.BeginTransaction(IsolationLevel.Serializable)
-                        Dim result = ExecuteCashSettlementWithin(proposal, conn, tr, AddressOf CreateNew, AddressOf StoredNewManual, Function(line) SameTreePartition(line), Function(rows) SameTreePartition(rows), AddressOf PublishCashSettlement)
+                        Dim result = ExecuteCashSettlementWithin(proposal, conn, tr, createNew, storedNewManual,
+                            Function(line) actor.AllowsCashSettlementLine(conn, tr, proposal.Header.DocumentType, proposal.Card, line, proposal.CashAccount, proposal.IncomeAccount),
+                            Function(rows) actor.AllowsCashSettlementSources(conn, tr, proposal.Header.DocumentType, proposal.Card, rows),
+                            Function(committed)
+                                Dim reason As String = ""
+                                If SilaQaidDocumentCommandService.PostCashSettlementWithin(conn, tr, committed.QaidID, proposal.Header.DocumentType, actor, proposal.Card, reason) Then Return ""
+                                Return If(reason = "", "CASH_SETTLEMENT_POST_FAILED", reason)
+                            End Function)
                         If Not result.Succeeded Then
                             ' Only one refresh is allowed per save. The refresh runs inside this
                             ' transaction, and Continue Do then disposes it without committing
