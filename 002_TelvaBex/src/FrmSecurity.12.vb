@@ -250,8 +250,8 @@ Partial Public Class FrmSecurity
         Dim clearBranch = menu.Items.Add("إلغاء الفرع بالكامل")
         ' Both handlers capture the node under the cursor at the time of the click, not whichever
         ' node is focused later.
-        AddHandler selectBranch.Click, Sub() SetPermissionV2BranchGrant(hit.Node, True)
-        AddHandler clearBranch.Click, Sub() SetPermissionV2BranchGrant(hit.Node, False)
+        AddHandler selectBranch.Click, Sub() SetPermissionV2Branch(hit.Node, True)
+        AddHandler clearBranch.Click, Sub() SetPermissionV2Branch(hit.Node, False)
         menu.Show(TreeListPermissions, e.Location)
     End Sub
 

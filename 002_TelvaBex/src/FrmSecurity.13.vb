@@ -67,7 +67,7 @@ Partial Public Class FrmSecurity
                     .PermissionIDs = visibleRows.Select(Function(item) CInt(item("ID"))).ToList,
                     .PinRoute = WorkbenchPinRoute(row),
                     .SearchText = NormalizePermissionSearch(appName & " " & area & " " & caption & " " & String.Join(" ", visibleRows.Select(Function(item)
-                                                                                                                                                Return Convert.ToString(item("BaseCaption")) & " " & Convert.ToString(item("FieldName")) & " " & String.Join(" ", PermissionV2Actions.Select(Function(action) WorkbenchActionLabel(action)).Where(Function(label) label <> String.Empty))
+                                                                                                                                                Return Convert.ToString(item("BaseCaption")) & " " & Convert.ToString(item("FieldName")) & " " & String.Join(" ", PermissionV2Actions.Select(Function(action) VelratoPermissionTemplates.ActionCaption(action)).Where(Function(label) label <> String.Empty))
                                                                                                                                             End Function)))
                 })
                 End If

@@ -18,7 +18,7 @@ Partial Class FrmSecurity
         Dim schemaError As String = ""
         ' The gate runs the schema check once per key and connection string. A later load that
         ' skips the check leaves schemaError empty.
-        VelratoStartupSchemaGate.EnsureOnce("FrmSecurity.FinancialStatementsSchema", connectionString, Sub() schemaError = EnsureFinancialStatementsSchema())
+        VelratoStartupSchemaGate.EnsureOnce("FrmSecurity.FinancialStatementsSchema", connectionString, Sub() schemaError = VelratoFinancialStatementsSchemaService.EnsureSchema(connectionString))
         If schemaError <> "" Then
             ' Forgetting the gate after a failure lets the next load of this form try the schema
             ' check again.
