@@ -72,7 +72,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
                     Dim result = ExecuteReceiptCopyWithin(sourceQaid, sourceSheet, sourceDocument, request, connection, transaction,
                                                          AddressOf authority.AllowsNewManual, AddressOf authority.AllowsNewStoredManual,
                                                          Function(line) authority.AllowsNewStoredJournalLine(connection, transaction, line),
-                                                         AddressOf SilaQaidDocumentCommandService.AllowsViewAfterReserve)
+                                                         Function(receipt, header) authority.AllowsReceiptCopySource(connection, transaction, receipt, header))
                     If Not result.Succeeded Then Return result
                     ' The batch was already verified inside ExecuteReceiptCopyWithin. This repeats
                     ' the check as the last step before commit, under the same locks.
