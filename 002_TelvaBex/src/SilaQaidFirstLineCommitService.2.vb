@@ -71,7 +71,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
                 Using transaction = connection.BeginTransaction(IsolationLevel.Serializable)
                     Dim result = ExecuteReceiptCopyWithin(sourceQaid, sourceSheet, sourceDocument, request, connection, transaction,
                                                          AddressOf authority.AllowsNewManual, AddressOf authority.AllowsNewStoredManual,
-                                                         Function(line) authority.AllowsNewStoredJournalLine(connection, transaction, line),
+                                                         Function(line) authority.AllowsCopyLine(connection, transaction, request.DocumentType, request.SaveUser, line),
                                                          Function(receipt, header) authority.AllowsReceiptCopySource(connection, transaction, receipt, header))
                     If Not result.Succeeded Then Return result
                     ' The batch was already verified inside ExecuteReceiptCopyWithin. This repeats
