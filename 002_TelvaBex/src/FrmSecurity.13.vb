@@ -67,7 +67,7 @@ Partial Public Class FrmSecurity
                     .PermissionIDs = visibleRows.Select(Function(item) CInt(item("ID"))).ToList,
                     .PinRoute = WorkbenchPinRoute(row),
                     .SearchText = NormalizePermissionSearch(appName & " " & area & " " & caption & " " & String.Join(" ", visibleRows.Select(Function(item)
-                                                                                                                                                Return Convert.ToString(item("BaseCaption")) & " " & Convert.ToString(item("FieldName")) & " " & String.Join(" ", PermissionV2Actions.Select(Function(action) WorkbenchActionLabel(action)).Where(Function(label) label <> String.Empty))
+                                                                                                                                                Return Convert.ToString(item("BaseCaption")) & " " & Convert.ToString(item("FieldName")) & " " & String.Join(" ", PermissionV2Actions.Select(Function(action) VelratoPermissionTemplates.ActionCaption(action)).Where(Function(label) label <> String.Empty))
                                                                                                                                             End Function)))
                 })
                 End If
@@ -146,7 +146,7 @@ Partial Public Class FrmSecurity
         Dim result As New List(Of Integer)
         If String.IsNullOrWhiteSpace(moduleKey) OrElse String.Equals(moduleKey, "additional", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(moduleKey, "general", StringComparison.OrdinalIgnoreCase) OrElse PermissionTreeData Is Nothing Then Return result
         Dim departmentModuleKey = VelratoWorkspaceAuthorizationService.PermissionV2ModuleKey(moduleKey)
-        Dim layout = PermissionWorkbenchLayout.FirstOrDefault(Function(item) item.ModuleKey = moduleKey)
+        Dim layout = PermissionWorkbenchLayout.FirstOrDefault(Function(item) item.Key = moduleKey)
         Dim sourcePages As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         If layout IsNot Nothing Then
             sourcePages.Add(layout.SourcePageName)
