@@ -93,7 +93,7 @@ Partial Public Class FrmFatora
     ''' </summary>
     Private Async Sub DispatchGridLinePriceUpdate(TempIDNumber As Long, NewCurrSar As Decimal, TempUnitKmia As Decimal, Optional offerSameItemPrice As Boolean = False)
         Await RunTrackedUserItemEntryAsync(
-            Function() SetKmiaCoreAsync(ItemEntryUsesAsyncIO(), TempIDNumber, TempIDNumber, NewCurrSar, TempUnitKmia, offerSameItemPrice)
+            Function() SetKmiaCoreAsync(ShouldUseAsyncItemEntryIo(), TempIDNumber, TempIDNumber, NewCurrSar, TempUnitKmia, offerSameItemPrice)
         )
     End Sub
 

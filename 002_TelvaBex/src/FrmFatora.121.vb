@@ -68,7 +68,7 @@ Partial Public Class FrmFatora
                     Exit Sub
                 End If
 
-                Await RunTrackedUserItemEntryAsync(Function() AddItemAsync())
+                Await RunTrackedUserItemEntryAsync(Function() EnterItemCoreAsync(True))
             End If
         ElseIf e.KeyCode = Keys.Space Then
             ChSkipAddKmia.Checked = True
@@ -85,7 +85,7 @@ Partial Public Class FrmFatora
 
                 ' Enter adds the item only while the name box is blank.
                 If ItemName.Text.Trim() = "" Then
-                    Await RunTrackedUserItemEntryAsync(Function() AddItemAsync())
+                    Await RunTrackedUserItemEntryAsync(Function() EnterItemCoreAsync(True))
                 End If
             End If
         Else
@@ -95,7 +95,7 @@ Partial Public Class FrmFatora
     End Sub
 
     Private Async Sub BtnEnterButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BtnEnter.Click
-        Await RunTrackedUserItemEntryAsync(Function() AddItemAsync())
+        Await RunTrackedUserItemEntryAsync(Function() EnterItemCoreAsync(True))
     End Sub
 
 

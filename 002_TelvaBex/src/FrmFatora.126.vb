@@ -61,7 +61,7 @@ Partial Public Class FrmFatora
         Await RunTrackedUserItemEntryAsync(
             Async Function()
                 Await UpdateInvoicePricesByRatioAsync(
-                    UsesAsyncInvoiceIO,
+                    ShouldUseAsyncItemEntryIo(),
                     rows,
                     focusedRowID,
                     operationCurrSarf,

@@ -79,7 +79,7 @@ Partial Public Class FrmFatora
             ' it through the normal tracked entry path.
             If Not saved AndAlso OBJ.ToDec(Me.ItemID.Text, Nothing) = itemId Then
                 Me.FatoraKmia.Text = CStr(OBJ.ToDec(quantity, "0.000"))
-                Await Me.RunTrackedUserItemEntryAsync(AddressOf Me.SaveEnteredItemLineAsync)
+                Await Me.RunTrackedUserItemEntryAsync(AddressOf Me.SaveItemFromUserAsync)
                 saved = Me._completedNativeItemSaves > savesBefore
             ElseIf saved AndAlso quantity <> 1 Then
                 Await Me.AdjustEwaaLineQuantityAsync(CLng(itemId), CDec(quantity))

@@ -1118,7 +1118,7 @@ Partial Public Class FrmFatora
                 ' is skipped when a newer request has since been registered for the same document.
                 If vlq AndAlso vlo Is Nothing AndAlso Not vnm Then
                     Try
-                        Dim suspendOutcome As TelvaBex.FatoraLegacySuspensionOutcome = Nothing
+                        Dim suspendOutcome As TelvaBex.VelratoInvoicePostingResult = Nothing
                         ' The key must be built exactly as at the commit step, from document id,
                         ' type and connection string, or the version lookup misses.
                         Dim taskKey = vns.InvoiceJournalTaskKey(vlh, vli, vlg.ConnectionString)

@@ -71,7 +71,7 @@ Partial Public Class FrmFatora
                             Try
                                 BeginInvoke(
                                     Sub()
-                                        EntryDeleteRowAt(handle)
+                                        EntryDeleteLineAt(handle)
                                     End Sub)
                             Catch
                             End Try

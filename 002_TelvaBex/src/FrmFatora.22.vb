@@ -230,7 +230,7 @@ Partial Public Class FrmFatora
         If entry Is Nothing Then Return False
         If _approveNoWaitUiScheduler Is Nothing Then
             ' Captured from the calling thread on first use, so this must first run on the UI
-            ' thread. InvoiceApprovalCompleted then runs there.
+            ' thread. OnApproveNoWaitPostingCompleted then runs there.
             _approveNoWaitUiScheduler = TaskScheduler.FromCurrentSynchronizationContext()
         End If
         ' The display is stored under the entry id before the continuation is attached, so the
@@ -242,7 +242,7 @@ Partial Public Class FrmFatora
         ' alike.
         pendingTask.ContinueWith(
             Sub(completed As Task)
-                InvoiceApprovalCompleted(completed, entry.Id)
+                OnApproveNoWaitPostingCompleted(entry, CType(completed, Task(Of String)))
             End Sub, CancellationToken.None, TaskContinuationOptions.None, _approveNoWaitUiScheduler)
         SilaWorkspacePerformanceTrace.Write("invoice.approve.click", NameOf(FrmFatora),
             "freeMs=" & ApproveNoWaitElapsedMs(clickStamp).ToString(Globalization.CultureInfo.InvariantCulture) &

@@ -8,7 +8,7 @@ Partial Public Class FrmFatora
 
     Public Sub SetSar(ByVal TempIDNumber As Long, ByVal TemCurrSar As Decimal, Optional ByVal TempUnitKmia As Decimal = 0, Optional ByVal SkipUiRefresh As Boolean = False, Optional ByVal RunSynchronously As Boolean = False, Optional ByVal FastEditMode As Boolean = False, Optional ByVal OfferSameItemPrice As Boolean = False, Optional ByVal OldSarOverride As Decimal? = Nothing)
         If IsManufacturingBatchUiActive Then
-            Dim uiUpdate As System.Action = AddressOf RefreshAllFatora
+            Dim uiUpdate As System.Action = AddressOf RefreshManufacturingBatchReadFromCurrentContext
             ' SetSar may run off the UI thread, so the refresh is marshalled back with Invoke.
             If Me.InvokeRequired Then Me.Invoke(CType(uiUpdate, [Delegate])) Else uiUpdate()
             Return
@@ -71,7 +71,7 @@ Partial Public Class FrmFatora
         Return RunTrackedUserItemEntryAsync(Async Function()
                                                 ' A change arriving while another entry is in
                                                 ' progress is dropped with a warning, not queued.
-                                                If Not BeginItemEntryShift() Then
+                                                If Not PrepareShiftForItemEntryOncePerDocument() Then
                                                     ShowTransientWarning("TelvaBex", "جارٍ تغيير السعر", "لم يتم حفظ التغيير لأن عملية إدخال أخرى ما تزال قيد التنفيذ.") : Return
                                                 End If
                                                 Await ChangeFatoraCurrSarfCoreAsync(True, TempOldCurrSarf, TempOldCurrID)

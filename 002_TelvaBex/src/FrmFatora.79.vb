@@ -118,9 +118,9 @@ Partial Public Class FrmFatora
         Try
             saveResult = Await Task.Run(Function()
                                             If postingOperation Is Nothing Then
-                                                Return InvoicePostingLib.PostInvoiceEdit(request)
+                                                Return SilaInvoiceDocumentPostingService.SaveApprovedManufacturingEdit(operationConnection, request, Nothing)
                                             End If
-                                            Return InvoicePostingLib.PostInvoiceEditWithOperation(request, postingOperation)
+                                            Return SilaInvoiceDocumentPostingService.SaveApprovedManufacturingEdit(operationConnection, request, postingOperation)
                                         End Function)
         Catch ex As Exception
             XtraMessageBox.Show(Me, ex.GetBaseException().Message, "لم تكتمل العملية على مذكرة التصنيع",
@@ -141,7 +141,7 @@ Partial Public Class FrmFatora
         ShowManufacturingValuationHint()
         Try
             Dim reloadedDoc = Await Task.Run(Function() _
-                ManufacturingBatchLib.LoadDocument(operationConnection, operationInvoice, operationSheet, SQLconSTR))
+                SilaManufacturingBatchService.Load(operationConnection, operationInvoice, operationSheet))
             Return reloadedDoc
         Catch ex As Exception
             ' The edit is already committed at this point, so a failed reload returns a minimal

@@ -44,7 +44,7 @@ Private Async Sub BarInvoiceOrderDown_ItemClick(sender As Object, e As ItemClick
     Await Me.MoveInvoiceLineAsync(1)
 End Sub
 Private Async Sub EnterTypedItemFromBar()
-    Await Me.RunTrackedUserItemEntryAsync(AddressOf Me.ProcessUserItemFromTextbox)
+    Await Me.RunTrackedUserItemEntryAsync(Function() Me.EnterItemCoreAsync(True))
 End Sub
 Private Async Function PrepareMarbleDraftAsync() As Task(Of Boolean)
     ' A DocumentWait value of 1 is already editable and needs no reopening.

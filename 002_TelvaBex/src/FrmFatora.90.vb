@@ -103,7 +103,7 @@ Partial Public Class FrmFatora
                 ' A plain barcode is replayed through the ordinary barcode commit path, as if
                 ' typed and confirmed.
                 Me.ItemBarcode.Text = nextValue
-                Await Me.RunTrackedUserItemEntryAsync(AddressOf Me.CommitItemBarcodeEnterCoreAsync).ConfigureAwait(True)
+                Await Me.RunTrackedUserItemEntryAsync(Function() Me.EnterItemCoreAsync(True)).ConfigureAwait(True)
             Loop
         Catch ex As Exception
             ' On any error the remaining queue is discarded, so the same entry cannot fail
@@ -199,7 +199,7 @@ Partial Public Class FrmFatora
         ' If this counter has not grown after the entry, no line was saved.
         Dim entryEpoch = Me._completedNativeItemSaves
         Try
-            Await Me.RunTrackedUserItemEntryAsync(Function() Me.EnterShortcutItemByIdCoreAsync(itemId))
+            Await Me.RunTrackedUserItemEntryAsync(Function() Me.EnterItemCoreAsync(True, itemId))
             ' The entry completed without ever entering its commit phase: the
             ' item was refused (policy/permission/business rule). Such a
             ' refusal surfaces no modal form, so a pending cashier command

@@ -77,4 +77,77 @@ Partial Public Class FrmFatora
         Public uyg As FatoraJournalContext
     End Class
 
+    ' Item-entry reads and writes go async only inside a tracked entry session, which holds the
+    ' read cancellation source from its start to its Finally.
+    Private Function ShouldUseAsyncItemEntryIo() As Boolean
+        Return _invoiceEntryReadCancellation IsNot Nothing
+    End Function
+
+    Private ReadOnly Property InvoiceInitialLoadCompleted As Boolean
+        Get
+            Return Not InvoiceInitialLoadPending
+        End Get
+    End Property
+
+    Private Sub LogItemEntryFailure(ex As Exception, stage As String)
+        SilaWorkspacePerformanceTrace.Write("invoice.entry.failure", "FrmFatora",
+            "stage=" & stage & ";operation=" & If(_invoiceEntryTraceID, "standalone") & ";error=" & ex.GetType().Name & ": " & ex.Message)
+    End Sub
+
+    ' May be called from a pool thread, so the warning is posted to the form's thread and not awaited.
+    Private Sub ShowTransientWarning(source As String, title As String, text As String)
+        If IsDisposed OrElse Not IsHandleCreated Then Return
+        BeginInvoke(New Action(Sub() DevExpress.XtraEditors.XtraMessageBox.Show(Me, text, source & " - " & title, MessageBoxButtons.OK, MessageBoxIcon.Warning)))
+    End Sub
+
+    ' SetSar's write step: one line's price, with the values SetSar read on its own thread.
+    Private Sub ApplyPriceChange(isLocked As Boolean, documentName As String, documentNumber As Object, itemName As String, itemCode As Object,
+                                 newPrice As Decimal, lineId As Long, unitFactor As Decimal, oldPrice As Object, itemType As Object,
+                                 hasPermission As Boolean, itemFlag As Boolean, offerSameItemLines As Boolean)
+        Dim readRate As Func(Of Decimal) = Function() OBJ.ToDec(CurrSarf.Text, Nothing)
+        Dim writer As New SilaDataAccess
+        writer.SQLconn.ConnectionString = OBJ.SQLconn.ConnectionString
+        Dim closure As New SetSarClosure With {
+            .LineId = lineId, .NewPrice = newPrice, .UnitFactor = unitFactor, .ItemFlag = itemFlag,
+            .IsLocked = isLocked, .DataAccess = writer, .HasPermission = hasPermission,
+            .CurrencyRate = If(InvokeRequired, CDec(Invoke(readRate)), readRate()),
+            .ItemType = itemType, .ItemCode = itemCode, .ItemName = itemName, .DocumentName = documentName,
+            .DocumentNumber = documentNumber, .OldPrice = oldPrice, .OfferSameItemLines = offerSameItemLines, .FatoraForm = Me}
+        closure.ApplyPrice()
+    End Sub
+
+    ' A chain document opened from the order strip closed: the invoice screen hidden behind it
+    ' comes back and its strip is read again for what the child changed.
+    Friend Sub OrderWorkflowChildFormClosed(sender As Object, e As FormClosedEventArgs)
+        If IsDisposed OrElse Disposing Then Return
+        If Not Visible Then Show()
+        QueueOrderWorkflowRefresh()
+    End Sub
+
+    ' The grid's "pending document" watermark shows while the waiting-invoice notice does; that
+    ' notice is the watermark's repaint trigger.
+    Private Function HasPendingDocumentWatermark() As Boolean
+        Return BtnWaithigFatoraMesg.Visible
+    End Function
+
+    ' The account quick actions on the invoice's two account boxes act on the account shown,
+    ' in the invoice's currency (the text before the first "-" of its name) and work order.
+    Private Function GetTreeQuickActionContext() As SilaAccountQuickActionContext
+        Return TreeQuickActionContext(TreeID, TreeName)
+    End Function
+
+    Private Function GetTree2QuickActionContext() As SilaAccountQuickActionContext
+        Return TreeQuickActionContext(TreeID_2, TreeName_2)
+    End Function
+
+    Private Function TreeQuickActionContext(idEditor As DevExpress.XtraEditors.TextEdit, nameEditor As DevExpress.XtraEditors.ComboBoxEdit) As SilaAccountQuickActionContext
+        Return New SilaAccountQuickActionContext With {
+            .TreeID = OBJ.ToDec(idEditor.Text),
+            .TreeName = nameEditor.Text.Trim(),
+            .CurrID = OBJ.ToDec(CurrID.Text),
+            .CurrName = CurrName.Text.Split("-"c)(0).Trim(),
+            .WorkOrderID = OBJ.ToDec(GarmetraAmalID.Text),
+            .Owner = Me}
+    End Function
+
 End Class
