@@ -217,7 +217,7 @@ Partial Public Class FrmFatora
                         ' invariant culture so the number embeds in SQL without a locale
                         ' separator, e.g. "12" stays "12".
                         If CysarexBarcodeID = "" Then CysarexBarcodeID = "0"
-                        CysarexBarcodeID = OBJ.ToDec(CysarexBarcodeID).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                        CysarexBarcodeID = CDec(OBJ.ToDec(CysarexBarcodeID)).ToString(System.Globalization.CultureInfo.InvariantCulture)
 
 
                         If OBJ.ToDec(CysarexBarcodeID) <> 0 Then

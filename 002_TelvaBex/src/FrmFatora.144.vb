@@ -40,7 +40,7 @@ Partial Public Class FrmFatora
             ' worker.
             Dim enterNo As Object = OBJ.ToDec(Me.EwaaEnterNo.Text, Nothing)
             Dim treeId As Integer
-            Await Task.Run(Sub() patientAccount = LoadEwaaPatientAccount(enterNo))
+            Await Task.Run(Sub() patientAccount = VelratoInpatientDispenseService.ReadAdmission(CLng(enterNo)))
             treeId = 0
             If patientAccount IsNot Nothing AndAlso patientAccount.Rows.Count > 0 Then
                 treeId = CInt(OBJ.ToDec(patientAccount.Rows(0)("TreeID"), Nothing))
@@ -94,7 +94,9 @@ Partial Public Class FrmFatora
             Dim presLineKey As Guid = CType(row("PresLineKey"), Guid)
             ' The dispense is recorded only after the invoice line exists. If recording fails, the
             ' line stays on the invoice, and the message tells staff to reload the list.
-            If Await Task.Run(Function() Me.RecordEwaaDispense(fatoraId, prescriptionId, presLineKey, quantity)) Then
+            Dim dispenseSheet As Long = CLng(Me.DocumentType_Sheet)
+            Dim dispenseUser As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
+            If Await Task.Run(Function() VelratoInpatientDispenseService.RecordDispense(prescriptionId, presLineKey, fatoraId, dispenseSheet, CDec(quantity), dispenseUser)) Then
                 inserted.Add(itemName)
             Else
                 notDispensed.Add(itemName)
@@ -137,7 +139,7 @@ Partial Public Class FrmFatora
         If idNumber <= 0 OrElse targetQty <= currentQty Then
             Return True
         End If
-        Await Me.RunTrackedUserItemEntryAsync(Function() Me.ApplyEwaaLineQuantityAsync(medItemNo, idNumber, targetQty, currentQty))
+        Await Me.RunTrackedUserItemEntryAsync(Function() Me.ChangeSelectedInvoiceQuantityCoreAsync(True, targetQty - CDec(currentQty)))
         Return True
     End Function
 

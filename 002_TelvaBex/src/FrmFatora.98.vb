@@ -71,7 +71,7 @@ Partial Public Class FrmFatora
     Private Async Sub DispatchGridUnitUpdate(ByVal TempIDNumber As Long)
 
         Await RunTrackedUserItemEntryAsync(Function()
-                                               Return UpdateGridUnitFromUserAsync(TempIDNumber)
+                                               Return UpdateGridUnitFromUserAsync(ShouldUseAsyncItemEntryIo(), TempIDNumber)
                                            End Function)
 
     End Sub

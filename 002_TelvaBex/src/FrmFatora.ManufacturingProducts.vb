@@ -60,6 +60,12 @@ Partial Public Class FrmFatora
             If(e.Row Is Nothing, Nothing, currentRows.FirstOrDefault(Function(item) item.OutputLineID = e.Row.OutputLineID))
         Dim storeId = CLng(OBJ.ToDec(Me.StoreID.Text, Nothing))
         Dim changeMessage As Func(Of String, VelratoManufacturingBatchDocument) = Nothing
+        ' Each change is a draft operation guarded by the snapshot read above, or by the one the
+        ' approved-edit posting hands in; the mode and anchor are read here, on the form's thread.
+        Dim allocationMode = ManufacturingBatchAllocationMode
+        Dim anchorMovement = ManufacturingBatchAnchorMovementID
+        Dim saveOutputs As Func(Of String, VelratoManufacturingBatchDocument) = Function(snapshot) SilaManufacturingBatchService.SaveDraft(connectionString, outputId, documentType, currentRows, allocationMode, anchorMovement, If(snapshot, documentSnapshot))
+        Dim reloadOutput As Func(Of String, VelratoManufacturingBatchDocument) = Function(snapshot) SilaManufacturingBatchService.ReloadOutputDraft(connectionString, outputId, documentType, targetOutput, storeId, If(snapshot, documentSnapshot))
         Dim changesApplied As Boolean = False
         Try
             Select Case e.Action
@@ -69,7 +75,7 @@ Partial Public Class FrmFatora
                     ' product is used.
                     If targetOutput Is Nothing OrElse Not ManufacturingBatchContextCurrent(readVersion, connectionString, outputId, documentType) Then Return
                     If storeId <= 0 Then Throw New InvalidOperationException("اختر مخزن صرف الخامات أعلى الفاتورة أولًا.")
-                    changeMessage = Function(expr) expr
+                    changeMessage = Function(snapshot) SilaManufacturingBatchService.AddOutputDraft(connectionString, outputId, documentType, targetOutput, storeId, True, If(snapshot, documentSnapshot))
                 Case "Replace"
                     XtraMessageBox.Show(Me,
                                          "لتبديل المنتج احذف سطره ثم أضف المنتج المطلوب؛ تبقى المنتجات الأخرى وخاماتها محفوظة.",
@@ -78,7 +84,7 @@ Partial Public Class FrmFatora
                 Case "Delete"
                     If targetOutput Is Nothing Then Return
                     If XtraMessageBox.Show(Me, "حذف المنتج [" & targetOutput.ItemName & "] ومساهمته في الخامات؟", "حذف المنتج", MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> Windows.Forms.DialogResult.Yes Then Return
-                    changeMessage = Function(expr) expr
+                    changeMessage = Function(snapshot) SilaManufacturingBatchService.DeleteOutputDraft(connectionString, outputId, documentType, targetOutput.OutputLineID, If(snapshot, documentSnapshot))
                 Case "Quantity", "Reload"
                     If targetOutput Is Nothing Then Return
                     Dim quantity = targetOutput.Quantity
@@ -105,10 +111,10 @@ Partial Public Class FrmFatora
                     ' cancelled and reported as not applied.
                     If e.Action = "Quantity" AndAlso Not targetOutput.RecipeLoaded Then
                         targetOutput.Quantity = quantity
-                        changeMessage = Function(expr) expr
+                        changeMessage = saveOutputs
                     ElseIf OBJ.ToDec(DocumentWait.Text, Nothing) = 0 Then
                         targetOutput.Quantity = quantity
-                        changeMessage = Function(expr) expr
+                        changeMessage = reloadOutput
                     Else
                         Dim message = "المنتج: " & targetOutput.ItemName & Environment.NewLine &
                             "الكمية السابقة: " & targetOutput.Quantity.ToString("n3") &
@@ -120,14 +126,14 @@ Partial Public Class FrmFatora
                             Return
                         End If
                         targetOutput.Quantity = quantity
-                        changeMessage = Function(expr) expr
+                        changeMessage = reloadOutput
                     End If
                 Case "Price"
                     If Not ManufacturingBatchCanSeeCosts() Then Throw New UnauthorizedAccessException("ليس لديك صلاحية عرض أو تعديل توزيع تكلفة التصنيع.")
                     ' Price is edited only on lines allocated by relative value.
                     If targetOutput Is Nothing OrElse Not targetOutput.UseRelativeValueAllocation Then Return
                     If Not EditManufacturingEstimatedPrice(targetOutput) Then Return
-                    changeMessage = Function(expr) expr
+                    changeMessage = saveOutputs
                 Case "Unit"
                     If targetOutput Is Nothing OrElse Not PickManufacturingUnit(targetOutput) Then Return
                     If targetOutput.UseRelativeValueAllocation Then
@@ -141,9 +147,9 @@ Partial Public Class FrmFatora
                         ' The prompt shows only for a recipe line when DocumentWait is nonzero.
                         ' Refusing ends the action with no change.
                         If OBJ.ToDec(DocumentWait.Text, Nothing) <> 0 AndAlso Not XtraMessageBox.Show(Me, "تغيير الوحدة يعيد خامات آخر قالب لهذا المنتج فقط. تأكيد؟", "وحدة المنتج", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then Return
-                        changeMessage = Function(expr) expr
+                        changeMessage = reloadOutput
                     Else
-                        changeMessage = Function(expr) expr
+                        changeMessage = saveOutputs
                     End If
                 Case "Store"
                     If targetOutput Is Nothing Then Return
@@ -151,7 +157,7 @@ Partial Public Class FrmFatora
                     ' not.
                     If UserDr IsNot Nothing AndAlso OBJ.ToDec(UserDr("ChangeStore"), Nothing) = 0 Then Throw New InvalidOperationException("ليس لديك صلاحية تغيير مخزن الناتج.")
                     If Not PickManufacturingStore(targetOutput) Then Return
-                    changeMessage = Function(expr) expr
+                    changeMessage = saveOutputs
                 Case "Expiry"
                     If targetOutput Is Nothing Then Return
                     ' نافذة تاريخ الصلاحية — تاريخ أو فارغ / Expiration date dialog — date or blank
@@ -184,7 +190,7 @@ Partial Public Class FrmFatora
                         ' is kept.
                         targetOutput.SlahiaDate = If(expiryDateEdit.EditValue Is Nothing OrElse expiryDateEdit.EditValue Is DBNull.Value, CType(Nothing, Date?), expiryDateEdit.DateTime.Date)
                     End Using
-                    changeMessage = Function(expr) expr
+                    changeMessage = saveOutputs
                 Case "Percent", "Amount"
                     If Not ManufacturingBatchCanSeeCosts() Then Throw New UnauthorizedAccessException("ليس لديك صلاحية عرض أو تعديل توزيع تكلفة التصنيع.")
                     If targetOutput Is Nothing Then Return
@@ -194,11 +200,11 @@ Partial Public Class FrmFatora
                         Return
                     End If
                     If Not EditManufacturingOverhead(targetOutput, e.Action = "Amount") Then Return
-                    changeMessage = Function(expr) expr
+                    changeMessage = saveOutputs
                 Case "Contributions"
                     Dim contributions = EditManufacturingContributions()
                     If contributions Is Nothing Then Return
-                    changeMessage = Function(expr) expr
+                    changeMessage = Function(snapshot) SilaManufacturingBatchService.SaveContributionsDraft(connectionString, outputId, documentType, contributions, If(snapshot, documentSnapshot))
             End Select
             ' No change function means the action ended without an edit.
             If changeMessage Is Nothing OrElse Not ManufacturingBatchContextCurrent(readVersion, connectionString, outputId, documentType) Then Return
