@@ -108,7 +108,10 @@ Partial Public Class FrmFatora
         Dim accepted As Boolean = False
 
         'صف إدخال قائم: أكمِل إدخاله أولاً — وإلا تبقى البضاعة «تُنتظر» ومؤقت حفظ حصتها يكرّرها.
-        Await RunTrackedUserItemEntryAsync(Function() AttachPendingQtyToGrid(False, progress))
+        Await RunTrackedUserItemEntryAsync(Function()
+                                               accepted = True
+                                               Return ImportPastedLinesCoreAsync(lines, options, progress, result)
+                                           End Function)
 
         If Not accepted Then
             Return SilaImportSaveResult.Fail("شاشة الفاتورة مشغولة بإدخال صنف؛ أكمل الإدخال ثم أعد المحاولة.")

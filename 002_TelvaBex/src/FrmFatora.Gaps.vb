@@ -150,4 +150,29 @@ Partial Public Class FrmFatora
             .Owner = Me}
     End Function
 
+    ' An allocation menu item picks its mode in the mode combo, as the menu's click closure (ayf.vbn)
+    ' does: only while expenses can be edited and for form types 2 and 4.
+    Private Sub SelectExpenseAllocationMethod(index As Integer)
+        If InvoiceExpenseCanEdit() AndAlso (FormType_Number = 2 OrElse FormType_Number = 4) Then _expenseMode.SelectedIndex = index
+    End Sub
+
+    ' The background half of ManufacturingEditPermissionCached's fast path: a fresh decision is
+    ' stored while the cache still holds the same key (a transient denial is not stored), and the
+    ' refresh flag is cleared. A failed refresh keeps the cached answer.
+    Private Sub RefreshManufacturingEditPermission(key As String, action As String)
+        Try
+            Dim decision = SilaPermissionEvaluator.EvaluateDocumentDecision(14, action, True)
+            If decision.ExecuteAllowed OrElse Not decision.Transient Then
+                BeginInvoke(New Action(Sub()
+                                           If Not String.Equals(_manufacturingEditPermissionKey, key, StringComparison.Ordinal) Then Return
+                                           _manufacturingEditPermission = decision.ExecuteAllowed
+                                           _manufacturingEditPermissionTick = Environment.TickCount
+                                       End Sub))
+            End If
+        Catch ex As Exception
+        Finally
+            _manufacturingEditPermissionRefreshing = False
+        End Try
+    End Sub
+
 End Class
