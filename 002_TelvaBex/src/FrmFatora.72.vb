@@ -55,7 +55,7 @@ Partial Public Class FrmFatora
         BtnDocumentWait.Enabled = False
         BtnFatoraDon.Enabled = False
         Dim disposition As ProformaTarget = ResolveConvertedTarget(ReadProformaRow(), ConvertedNoteRegex)
-        If disposition = ProformaTarget.NoSourceNote Then
+        If disposition = ProformaTarget.NoPointer Then
             HideProformaConversionUi()
             Return
         End If

@@ -175,4 +175,14 @@ Partial Public Class FrmFatora
         End Try
     End Sub
 
+    ' The grid's max-unit quantity edit outside fast mode: as the fast path does, the amount typed
+    ' in the max unit becomes the line's unit (entered x max-unit factor / line factor, e.g.
+    ' 2 x 12 / 1 = 24) and the difference goes through the ordinary quantity update.
+    Private Async Function UpdateGridMaxUnitQuantityFromUserAsync(itemId As Long, idNumber As Long, enteredMaxUnitQuantity As Decimal, currentInvoiceQuantity As Decimal) As Task
+        If Not Await LoadMaxUnitCacheAsync(True, itemId) Then Return
+        Dim newQuantity As Decimal = enteredMaxUnitQuantity * MaxUnitCacheUnitKmia / Math.Max(CDec(OBJ.ToDec(GridView1.GetFocusedRowCellValue("UnitKmia"))), 0.000001D)
+        If newQuantity <= 0D Then Return
+        Await UpdateGridQuantityFromUserAsync(itemId, idNumber, newQuantity - currentInvoiceQuantity, newQuantity)
+    End Function
+
 End Class

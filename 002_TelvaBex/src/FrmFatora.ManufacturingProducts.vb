@@ -141,7 +141,7 @@ Partial Public Class FrmFatora
                         ' values.
                         Dim resolvedItemId = targetOutput.ItemID
                         Dim resolvedUnitId = targetOutput.UnitID
-                        targetOutput.EstimatedUnitPrice = Await Task.Run(Function() TelvaBexModule.GetItemBestPriceWithConversion(resolvedItemId, resolvedUnitId))
+                        targetOutput.EstimatedUnitPrice = Await Task.Run(Function() SilaManufacturingBatchService.ReadEstimatedUnitPrice(connectionString, resolvedItemId, resolvedUnitId))
                     End If
                     If targetOutput.RecipeLoaded Then
                         ' The prompt shows only for a recipe line when DocumentWait is nonzero.
