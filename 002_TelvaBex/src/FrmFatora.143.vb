@@ -49,7 +49,7 @@ Partial Public Class FrmFatora
             ElseIf enterNo > 0 Then
                 Dim enterResult As DataTable = Nothing
                 Await Task.Run(Sub()
-                                   enterResult = sqldatabase.getdatatable($"SELECT TreeID,[TreeNameText] FROM dbo.Vw_AdmissionNo WHERE EnterNo = {enterNo}{TelvaBexModule.AdmHospitalBranchFilterAndClause()}")
+                                   enterResult = MedicalClinicalSql.GetDataTable($"SELECT TreeID,[TreeNameText] FROM dbo.Vw_AdmissionNo WHERE EnterNo = {enterNo}{TelvaBexModule.AdmHospitalBranchFilterAndClause()}")
                                End Sub)
                 ' The form can close while the query runs, and touching its controls after that
                 ' would throw.
@@ -142,9 +142,9 @@ Partial Public Class FrmFatora
                 Dim allEwaa As DataTable = Nothing
                 Dim admEwaa As DataTable = Nothing
                 Await Task.Run(Sub()
-                                   allEwaa = sqldatabase.getdatatable($"EXEC dbo.sp_GetWaitUsingDrugsByAdmissionNo {enterNoValue};")
+                                   allEwaa = MedicalClinicalSql.GetDataTable($"EXEC dbo.sp_GetWaitUsingDrugsByAdmissionNo {enterNoValue};")
                                    If usePatientTreeEwaa Then
-                                       admEwaa = sqldatabase.getdatatable($"SELECT TreeID,[TreeNameText] FROM dbo.Vw_AdmissionNo WHERE EnterNo = {enterNoValue}{TelvaBexModule.AdmHospitalBranchFilterAndClause()}")
+                                       admEwaa = MedicalClinicalSql.GetDataTable($"SELECT TreeID,[TreeNameText] FROM dbo.Vw_AdmissionNo WHERE EnterNo = {enterNoValue}{TelvaBexModule.AdmHospitalBranchFilterAndClause()}")
                                    End If
                                End Sub)
                 If IsDisposed OrElse Disposing Then Exit Sub
