@@ -49,7 +49,7 @@ Partial Public Class FrmGarmetraAmal
         If ERR <> "" Then
             ' On failure the form is not reloaded. The message tells the user to re-read the
             ' record, because the outcome is unconfirmed.
-            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حذف السجل" & vbCrLf & ERR, "FrmGarmetraAmal.BtnDelete_Click", Me)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حذف السجل" & vbCrLf & ERR, "FrmGarmetraAmal.BtnDelete_Click", Me, MessageBoxIcon.Error)
             Exit Sub
         End If
         ' The history entry is written after the SQL succeeds and before the reload, while
@@ -154,7 +154,7 @@ Partial Public Class FrmGarmetraAmal
             ' read succeeded.
             StatusReported = (ERR = "")
             If ERR <> "" Then
-                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmGarmetraAmal.GarmetraAmalID_KeyDown", Me)
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmGarmetraAmal.GarmetraAmalID_KeyDown", Me, MessageBoxIcon.Error)
             End If
             ' Once the cost entry in QaidID_GarmetraAmalCost exists and is not deleted, the load value
             ' is locked. Nothing in this handler unlocks it again.

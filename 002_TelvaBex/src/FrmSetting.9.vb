@@ -67,7 +67,7 @@ Partial Public Class FrmSetting
         Try : DevExpress.XtraSplashScreen.SplashScreenManager.ShowDefaultWaitForm() : Catch : End Try
         Dim Sql = "UPDATE TblFatoraHaraka SET ItemCost=(SELECT ItemCost FROM TblItem WHERE ItemID=TblFatoraHaraka.ItemID)" +
               " WHERE DocumentType IN (SELECT SheetID FROM TblSheet WHERE DocumentType=1)"
-        ERR = OBJ.SqlCommand(Sql) : If ERR.Trim <> "" Then FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في تعديل أسعار تكلفة الأصناف في الفاتورة" + vbNewLine + ERR.Trim, "FrmSetting.SimpleButton1_Click", Me)
+        ERR = OBJ.SqlCommand(Sql) : If ERR.Trim <> "" Then FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في تعديل أسعار تكلفة الأصناف في الفاتورة" + vbNewLine + ERR.Trim, "FrmSetting.SimpleButton1_Click", Me, MessageBoxIcon.Error)
         Try : DevExpress.XtraSplashScreen.SplashScreenManager.CloseDefaultWaitForm() : Catch : End Try
     End Sub
 
@@ -79,7 +79,7 @@ Partial Public Class FrmSetting
         Dim Sql = "UPDATE TblItem SET DefultItemBarcode=(SELECT TOP(1) ItemBarcode FROM TblBarcode WHERE ItemID=TblItem.ItemID AND (Alhozma IS NULL OR Alhozma=''))" +
               " WHERE DefultItemBarcode='' OR DefultItemBarcode IS NULL"
         ERR = OBJ.SqlCommand(Sql)
-        If ERR.Trim <> "" Then FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في تعديل أسعار تكلفة الأصناف في الفاتورة" + vbNewLine + ERR.Trim, "FrmSetting.SimpleButton2_Click", Me)
+        If ERR.Trim <> "" Then FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في تعديل أسعار تكلفة الأصناف في الفاتورة" + vbNewLine + ERR.Trim, "FrmSetting.SimpleButton2_Click", Me, MessageBoxIcon.Error)
         Try : DevExpress.XtraSplashScreen.SplashScreenManager.CloseDefaultWaitForm() : Catch : End Try
     End Sub
 
@@ -89,7 +89,7 @@ Partial Public Class FrmSetting
         ' Only the default unit row (UnitDefult=1) takes the item's ItemSar. Other units keep
         ' their prices.
         ERR = OBJ.SqlCommand("UPDATE TblUnity SET UnitSar=(SELECT TOP(1) ItemSar FROM TblItem WHERE ItemID=TblUnity.ItemID) WHERE UnitDefult=1")
-        If ERR.Trim <> "" Then FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في تعديل أسعار تكلفة الأصناف في الفاتورة" + vbNewLine + ERR.Trim, "FrmSetting.SimpleButton3_Click", Me)
+        If ERR.Trim <> "" Then FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في تعديل أسعار تكلفة الأصناف في الفاتورة" + vbNewLine + ERR.Trim, "FrmSetting.SimpleButton3_Click", Me, MessageBoxIcon.Error)
         Try : DevExpress.XtraSplashScreen.SplashScreenManager.CloseDefaultWaitForm() : Catch : End Try
     End Sub
 
@@ -122,7 +122,7 @@ Partial Public Class FrmSetting
             If ERR <> "" Then
                 ' Exit Sub skips the close after the loop, so the wait form is closed here first.
                 Try : DevExpress.XtraSplashScreen.SplashScreenManager.CloseDefaultWaitForm() : Catch : End Try
-                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حذف السجل" + vbNewLine + ERR.Trim, "FrmSetting.SimpleButton4_Click", Me) : Exit Sub
+                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حذف السجل" + vbNewLine + ERR.Trim, "FrmSetting.SimpleButton4_Click", Me, MessageBoxIcon.Error) : Exit Sub
             End If
         Next : Try : DevExpress.XtraSplashScreen.SplashScreenManager.CloseDefaultWaitForm() : Catch : End Try
     End Sub
@@ -326,7 +326,7 @@ Partial Public Class FrmSetting
         End If
         If DevExpress.XtraEditors.XtraMessageBox.Show("هـل تريد تأكيد حذف الـبيانات ؟", "رسـالة", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.No Then Exit Sub
         ERR = OBJ.SqlCommand("DELETE FROM TblProgSetting WHERE ProgGroupNo=" & OBJ.ToDec(ProgGroupNo.Text))
-        If ERR.Trim <> "" Then FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حذف السجل" + vbNewLine + ERR.Trim, "FrmSetting.BtnDeleteProg_Click", Me) : Exit Sub
+        If ERR.Trim <> "" Then FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حذف السجل" + vbNewLine + ERR.Trim, "FrmSetting.BtnDeleteProg_Click", Me, MessageBoxIcon.Error) : Exit Sub
         SetUserHistory(0, 0, "حذف إعدادات المجموعة", "حذف إعدادات المجموعة: [ " & OBJ.ToDec(ProgGroupNo.Text) & "-" & ProgGroupName.Text.Trim & " ]  عند الساعة:  " & Now & "  ")
         ' The form reloads only if the runtime settings refreshed.
         If RefreshRuntimeProgramSettings() Then Frm_Setting_Load(Nothing, Nothing)

@@ -295,7 +295,7 @@ Partial Public Class FrmTreeMelsavel
     Private Sub TreeID_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs)
         ERR = OBJ.GetDataRowByQuery("SELECT TreeID, ItemName FROM TblItem WHERE TreeID=" & OBJ.ToDec(TreeID.Text), Me)
         If ERR <> "" Then
-            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmTreeMelsavel.TreeID_KeyDown", Me)
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmTreeMelsavel.TreeID_KeyDown", Me, MessageBoxIcon.Error)
             BtnNew_Click(Nothing, Nothing)
             Exit Sub
         Else

@@ -173,7 +173,7 @@ Public NotInheritable Class SilaReportStudio
         Next
 
         Dim allowed = AuthorizedFields(metadata)
-        For Each filter In definition.Filters
+        For Each filter As SilaReportFilter In definition.Filters
             Dim field As SilaReportFieldMetadata = Nothing
             If Not allowed.TryGetValue(filter.Key, field) Then
                 If metadata.Notes.Any(Function(n) n.Contains("مخفية")) Then

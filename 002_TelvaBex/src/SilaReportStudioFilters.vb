@@ -42,7 +42,7 @@ Friend NotInheritable Class SilaReportStudioFilters
         End If
 
         Dim conditions As New List(Of Compiled)()
-        For Each filter In filters
+        For Each filter As SilaReportFilter In filters
             Dim field As SilaReportFieldMetadata = Nothing
             ' A key without metadata, or with a null Type, is filtered as text.
             Dim fieldType As String = If(fields IsNot Nothing AndAlso fields.TryGetValue(filter.Key, field) AndAlso field IsNot Nothing,

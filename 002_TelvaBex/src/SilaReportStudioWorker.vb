@@ -168,7 +168,7 @@ Friend NotInheritable Class SilaReportStudioWorker
                         If sourceParams Is Nothing Then sourceParams = New JObject() : sourceDefinition("params") = sourceParams
                         ' Same-named filters override, and the others stay. For example, saved
                         ' {from:1,to:5} plus {to:9} gives {from:1,to:9}.
-                        For Each filter In CType(payload("params"), JObject).Properties() : sourceParams(filter.Name) = filter.Value.DeepClone() : Next
+                        For Each filter As JProperty In CType(payload("params"), JObject).Properties() : sourceParams(filter.Name) = filter.Value.DeepClone() : Next
                     End If
                 End If
                 ' Validation comes after the merge, so overridden filters are checked too.

@@ -391,7 +391,7 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
             .Alerts = dormantResult.Table,
             .AlertsErrorMessage = dormantResult.ErrorMessage,
             .ChartTitle = GetAnalysisDimensionTitle(analysisDimension),
-            .ChartBinding = New VelratoWorkspaceChartBindingDefinition With {
+            .ChartBinding = New SilaWorkspaceChartBindingDefinition With {
                 .ArgumentMember = "Argument",
                 .ValueMember = "MetricValue",
                 .ArgumentCaption = AccountCardsChartArgumentCaption(analysisDimension),

@@ -87,7 +87,7 @@ Public NotInheritable Class VelratoForeignCurrencyWorkspaceDashboardProvider
             .ChartErrorMessage = chartResult.ErrorMessage,
             .DetailRows = New Data.DataTable(),
             .ChartTitle = "عدد عمليات كل عملة",
-            .ChartBinding = New VelratoWorkspaceChartBindingDefinition With {.ArgumentMember = "Argument", .ValueMember = "MetricValue", .ArgumentCaption = "العملة", .ValueCaption = "عدد العمليات", .ArgumentFormatString = "{A}", .ValueFormatString = "{V:N0}"},
+            .ChartBinding = New SilaWorkspaceChartBindingDefinition With {.ArgumentMember = "Argument", .ValueMember = "MetricValue", .ArgumentCaption = "العملة", .ValueCaption = "عدد العمليات", .ArgumentFormatString = "{A}", .ValueFormatString = "{V:N0}"},
             .DetailTitle = "أحدث حركات شراء وبيع العملات",
             .ChartKind = VelratoWorkspaceModuleChartKind.Bar,
             .EmptyMessage = "لا توجد حركات عملات ضمن الفترة المحددة."

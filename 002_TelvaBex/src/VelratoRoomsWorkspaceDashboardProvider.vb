@@ -103,7 +103,7 @@ Public NotInheritable Class VelratoRoomsWorkspaceDashboardProvider
             .ChartErrorMessage = chart.ErrorMessage,
             .DetailRows = New DataTable(),
             .ChartTitle = "حالة الغرف الآن",
-            .ChartBinding = New VelratoWorkspaceChartBindingDefinition With {
+            .ChartBinding = New SilaWorkspaceChartBindingDefinition With {
                 .ArgumentMember = "Argument",
                 .ValueMember = "MetricValue",
                 .ArgumentCaption = "حالة الغرفة",
