@@ -158,7 +158,7 @@ Partial Public Class FrmShiftAnalysis
         If paper = ShiftPrintPaper.Thermal80 Then Return ShiftCloseReportRoute.Thermal
         ' The hospital summary needs the All scope, a single shift, and the hospital checks to
         ' pass. Anything else falls back to the generic grid.
-        If scope = ShiftPrintScope.All AndAlso Not IsMultiShiftScope() AndAlso HospitalCloseSummaryAvailable() Then
+        If scope = ShiftPrintScope.AllDetails AndAlso Not IsMultiShiftScope() AndAlso HospitalCloseSummaryAvailable() Then
             Return ShiftCloseReportRoute.HospitalSummary
         End If
         Return ShiftCloseReportRoute.GenericGrid

@@ -68,7 +68,7 @@ Partial Public Class FrmWhatsAppCenter
             For Each row In rows
                 If cancellation.IsCancellationRequested OrElse _closing OrElse IsDisposed OrElse Disposing Then Exit For
                 Dim number = row.RecipientE164
-                Dim result = Await SilaWhatsAppCenterPresenter.VerifyPhoneAsync(number, Function(item) _runtime.VerifyPhoneAsync(item, cancellation.Token))
+                Dim result = Await SilaWhatsAppCenterPresenter.VerifyPhoneAsync(number, Function(item) _runtime.CheckWhatsAppPhoneAsync(item, cancellation.Token))
                 ' Check cancellation again after the await, so an answer that arrives after a
                 ' cancel is dropped.
                 If Not cancellation.IsCancellationRequested AndAlso TryApplyBulkVerificationResult(row, result, rowGeneration) Then

@@ -180,7 +180,7 @@ Partial Public Class FrmWhatsAppCenter
                         Dim runtime = _runtime
                         ' No cancellation token is passed to the local unlink, so closing the form
                         ' does not stop it. Only the _closing check after it applies.
-                        Dim succeeded = Await Task.Run(Function() runtime.UnlinkStaleSessionLocally())
+                        Dim succeeded = Await Task.Run(Function() runtime.UnlinkPendingDeletionLocally())
                         If _closing Then Return
 
                         If succeeded Then

@@ -243,7 +243,7 @@ Partial Public Class FrmWhatsAppCenter
             Finally
                 _sessionLoading = False
             End Try
-            LblCredentialState.Text = If(_partnerCredentialConfigured, If(_runtime.UsesVelratoCloudBroker, "عبر خدمة سيلا", "مهيأ داخل بناء سيلا"), If(_runtime.UsesVelratoCloudBroker, "الإرسال فقط؛ الإدارة تحتاج خدمة سيلا", "غير مهيأ داخل بناء سيلا"))
+            LblCredentialState.Text = If(_partnerCredentialConfigured, If(_runtime.UsesSilaCloudBroker, "عبر خدمة سيلا", "مهيأ داخل بناء سيلا"), If(_runtime.UsesSilaCloudBroker, "الإرسال فقط؛ الإدارة تحتاج خدمة سيلا", "غير مهيأ داخل بناء سيلا"))
             _advancedLoaded = True
             Call RefreshRecoveryState()
 

@@ -274,7 +274,7 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
                         Dim draft = ordered(index)
                         ' Order numbers start at 1. For example, the third line in the list is
                         ' expected to read back with SilaLineOrder 3.
-                        draft.SilaLineOrder = index + 1
+                        draft.VelratoLineOrder = index + 1
                         If Not PersistedMatches(draft, ReadPersistedLine(connection, tx, identity.QaidID, draft.IDNumber)) OrElse Not VerifyBranchWitness(connection, tx, draft, draft.IDNumber, branchWitnesses(index)) Then Return VelratoQaidLineSaveResult.Failure("", "", "LINE_ORDER_VERIFY")
                     Next
                     Dim verifiedHeader As VelratoJournalCommandRecordContext = Nothing
@@ -361,7 +361,7 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
     Friend Shared Function PersistedMatches(expected As VelratoQaidLineDraft, actual As VelratoQaidLineDraft) As Boolean
         If expected Is Nothing OrElse actual Is Nothing Then Return False
         Return expected.IDNumber = actual.IDNumber AndAlso
-            expected.SilaLineOrder = actual.SilaLineOrder AndAlso
+            expected.VelratoLineOrder = actual.VelratoLineOrder AndAlso
             expected.QaidID = actual.QaidID AndAlso
             expected.DocumentType = actual.DocumentType AndAlso
             expected.DocumentID = actual.DocumentID AndAlso
@@ -585,7 +585,7 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
     Private Shared Function MapPersistedLine(reader As IDataRecord) As VelratoQaidLineDraft
         Dim draft = New VelratoQaidLineDraft With {
             .IDNumber = ToLong(reader("IDNumber")),
-            .SilaLineOrder = OptionalIdentity(reader, "SilaLineOrder"),
+            .VelratoLineOrder = OptionalIdentity(reader, "SilaLineOrder"),
             .QaidID = ToLong(reader("QaidID")),
             .DocumentType = ToLong(reader("DocumentType")),
             .DocumentID = ToLong(reader("DocumentID")),

@@ -209,7 +209,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
         _administration.RecoverLocal(_authenticatedUserNumber)
     End Sub
 
-    Friend ReadOnly Property IsWorkerRunning As Boolean
+    Friend ReadOnly Property IsWorkerRunning As Boolean Implements ISilaWhatsAppApplicationWorkerRuntime.IsWorkerRunning
         Get
             Return _workerLifecycle.IsRunning
         End Get
