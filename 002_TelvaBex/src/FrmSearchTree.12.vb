@@ -27,6 +27,7 @@ Partial Public Class FrmSearchTree
         ChartSetting = 0
         DirectParent = 1
         ParentOrThirdLevel = 2
+        ParentAlways = 3
     End Enum
 
 End Class

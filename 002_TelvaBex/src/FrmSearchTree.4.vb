@@ -361,7 +361,7 @@ Partial Public Class FrmSearchTree
                         End If
                     Case VelratoPartyPickOutcome.ChooseLink, VelratoPartyPickOutcome.ChooseLinkOrControl
                         Using pick As New FrmPartyControlPick() With {
-                                .Kind = If(decision.Outcome = VelratoPartyPickOutcome.ChooseLinkOrControl, FrmPartyControlPick.PickKind.LinkOrControl, FrmPartyControlPick.PickKind.Link),
+                                .Kind = If(decision.Outcome = VelratoPartyPickOutcome.ChooseLinkOrControl, FrmPartyControlPick.PickKind.Mixed, FrmPartyControlPick.PickKind.Link),
                                 .PartyName = partyName}
                             For Each link As SilaPartyLinkInfo In decision.Links
                                 pick.Items.Add(New FrmPartyControlPick.PickItem() With {.Key = link.TreeID, .Caption = link.DisplayName, .TypeCaption = SilaSubLedgerControlService.PartyTypeCaption(link.PartyType)})

@@ -138,7 +138,7 @@ Partial Public Class FrmSetting
     Private Sub RefreshClassicShellSetting()
         ' The toggle appears only when SystemTypeName equals SilaName, ignoring case. Only user
         ' number 0 can change it, and only when the column exists.
-        Dim classicProgram = String.Equals(Convert.ToString(SystemTypeName), Convert.ToString(SilaName), StringComparison.OrdinalIgnoreCase)
+        Dim classicProgram = String.Equals(Convert.ToString(SystemTypeName), Convert.ToString(VelratoName), StringComparison.OrdinalIgnoreCase)
         Dim available = ProgSettingColumnExists("SilaClassicShell")
 
         ClassicShellToggle.Visible = classicProgram
@@ -192,7 +192,7 @@ Partial Public Class FrmSetting
 
     Private Function SaveClassicShellGlobalValue() As Boolean
         If Not String.Equals(Convert.ToString(SystemTypeName),
-                             Convert.ToString(SilaName),
+                             Convert.ToString(VelratoName),
                              StringComparison.OrdinalIgnoreCase) Then Return True
         If Not ProgSettingColumnExists("SilaClassicShell") Then Return True
         If VelratoWorkspaceAuthorizationService.CurrentUserNumber() <> 0 Then Return True

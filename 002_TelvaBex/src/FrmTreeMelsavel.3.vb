@@ -58,7 +58,7 @@ Partial Public Class FrmTreeMelsavel
     End Sub
 
     Private Sub InitializeBalanceBranchFilter()
-        Dim enabled = SilaDimensionUi.WireBranchFilter(BranchID, BranchName)
+        Dim enabled = SilaDimensionUi.WireBranchFilter(BranchID, BranchName, LabelBranch)
         Dim singleBranch = False
         SilaDimensionUi.ResetDocumentBranch(BranchID, BranchName)
         If enabled Then

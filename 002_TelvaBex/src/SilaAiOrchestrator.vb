@@ -16,7 +16,7 @@ Public NotInheritable Class SilaAiOrchestrator
         If use IsNot Nothing AndAlso use.IsWeb Then
             Return use.ChatId = chatId AndAlso VelratoAiChannelPolicy.IsWebChat(chatId) AndAlso use.Work IsNot Nothing _
                 AndAlso SilaActivationRuntime.IsLicenseWorkCurrent(use.Work) _
-                AndAlso VelratoModuleAccessService.HasSilaAiLicence() AndAlso VelratoWebSeats.RouteAllowsWeb()
+                AndAlso VelratoModuleAccessService.HasVelratoAiLicence() AndAlso VelratoWebSeats.RouteAllowsWeb()
         End If
 
         Dim currentWork = SilaActivationRuntime.CaptureLicenseWork()

@@ -120,7 +120,7 @@ Public NotInheritable Class SilaReportStudioAccess
     Friend Shared Function IsSilaProduct() As Boolean
         Try
             Dim systemType As String = Convert.ToString(TelvaBexModule.SystemTypeName)
-            Dim silaType As String = Convert.ToString(TelvaBexModule.SilaName)
+            Dim silaType As String = Convert.ToString(TelvaBexModule.VelratoName)
             ' Both names must be non-blank, and they are compared ignoring case. Any exception
             ' counts as not the product.
             Return Not String.IsNullOrWhiteSpace(systemType) AndAlso
@@ -134,7 +134,7 @@ Public NotInheritable Class SilaReportStudioAccess
     Friend Shared Function CompanyHasAiLicence() As Boolean
         Try
             Using SilaExecutionUserContext.BeginCompanyServiceScope()
-                Return VelratoModuleAccessService.HasSilaAiLicence()
+                Return VelratoModuleAccessService.HasVelratoAiLicence()
             End Using
         Catch
             ' An error while checking the licence counts as no licence.

@@ -81,7 +81,7 @@ Friend NotInheritable Class SilaReportStudioService
     Friend Shared Sub DemandAiLicensed(ByVal context As VelratoReportStudioContext)
         DemandCurrentAuthority(context)
         If Not SilaReportStudioAccess.IsSilaProduct() Then Throw New UnauthorizedAccessException("استوديو التقارير متاح في نظام سيلا.")
-        If Not context.ReportAllowed("BarSilaAi") OrElse Not VelratoModuleAccessService.HasSilaAiLicence() Then
+        If Not context.ReportAllowed("BarSilaAi") OrElse Not VelratoModuleAccessService.HasVelratoAiLicence() Then
             Throw New UnauthorizedAccessException("محرك التقارير يحتاج صلاحية وترخيص سيلا AI.")
         End If
     End Sub

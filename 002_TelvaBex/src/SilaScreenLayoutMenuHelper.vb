@@ -748,7 +748,7 @@ Public Module SilaScreenLayoutMenuHelper
             emptyItem.Enabled = False
             loadGroup.Items.Add(emptyItem)
         Else
-            For Each layout In layouts
+            For Each layout As VelratoScreenLayoutService.ScreenLayoutInfo In layouts
                 Dim layoutItem As New DXMenuItem(layout.LayoutName, AddressOf LayoutDxMenuItem_Click)
                 ' The default layout is marked with the Set Default icon.
                 layoutItem.SvgImage = If(layout.IsDefault, CommandSvg(CommandSaveDefault), CommandSvg(CommandLoad))

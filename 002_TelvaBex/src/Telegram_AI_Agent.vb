@@ -265,7 +265,7 @@ Public NotInheritable Class VelratoTelegramResponseBuilder
                         .DocumentCaption = SilaResultFormatter.CleanTelegramReportCaption(If(document.DocumentCaption, result.MessageText)),
                         .DocumentFileName = If(document.DocumentFileName, ""),
                         .DocumentMimeType = If(document.DocumentMimeType, "application/pdf"),
-                        .NativeVelratoReport = document.NativeVelratoReport
+                        .NativeSilaReport = document.NativeSilaReport
                     })
                 End If
             Next

@@ -735,7 +735,7 @@ Public NotInheritable Class VelratoAiEngine
         Dim result As SilaProcessResult
         ' A single file that is not a native report is returned directly. Anything else goes out
         ' as a batch.
-        If documents.Count = 1 AndAlso Not documents(0).NativeVelratoReport Then
+        If documents.Count = 1 AndAlso Not documents(0).NativeSilaReport Then
             Dim document = documents(0)
             result = SilaProcessResult.CreateSuccess(representation, sqlText, 0, "silaai_answer", document.DocumentPath, document.DocumentCaption, document.DocumentFileName, document.DocumentMimeType)
         ElseIf documents.Count > 0 Then
