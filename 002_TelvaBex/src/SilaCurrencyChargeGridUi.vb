@@ -585,7 +585,7 @@ Public Class SilaCurrencyChargeGridUi
 
     Private Function UserRows() As List(Of DataRow)
         ' Includes blank lines. The table's own order is ignored, and Seq decides.
-        Return (From row As DataRow In _table.Rows Order By LongOf(row, "Seq")).ToList()
+        Return (From row As DataRow In _table.Rows.Cast(Of DataRow)() Order By LongOf(row, "Seq")).ToList()
     End Function
 
     ' current row of the charge grid

@@ -577,7 +577,7 @@ Friend NotInheritable Class SilaInvoiceDraftTools
     Public Sub ExecuteBatch(statements As IEnumerable(Of String))
         Dim sql = statements.ToArray()
         Execute(Sub(c, t)
-                    For Each text In sql
+                    For Each text As String In sql
                         Using command = MakeCommand(c, t, text)
                             command.ExecuteNonQuery()
                         End Using

@@ -735,7 +735,7 @@ Partial Public Class UcItemMasterManagement
             .ItemCodeSeriesID = ReadLong(TxtCategorySeriesID.Text)
         }
 
-        ExecuteSave(Function() VelratoItemMasterDataService.SaveCategory(ConnectionString, SaveUser, category), UcItemMasterSection.Category)
+        ExecuteSave(Function() VelratoItemMasterDataService.SaveCategory(category, ConnectionString, SaveUser), UcItemMasterSection.Category)
 
     End Sub
 
@@ -778,7 +778,7 @@ Partial Public Class UcItemMasterManagement
             .IsActive = ChkSeriesActive.Checked
         }
 
-        ExecuteSave(Function() VelratoItemMasterDataService.SaveCodeSeries(ConnectionString, SaveUser, series), UcItemMasterSection.CodeSeries)
+        ExecuteSave(Function() VelratoItemMasterDataService.SaveCodeSeries(series, ConnectionString, SaveUser), UcItemMasterSection.CodeSeries)
 
     End Sub
 

@@ -12,7 +12,7 @@ Partial Public Module SilaShiftService
     Public Function GetShiftCashMovement(ByVal shiftID As Long, ByVal khazenaID As Long) As Decimal
         Try
             If OBJ.ToDec(shiftID, Nothing) = 0 OrElse OBJ.ToDec(khazenaID, Nothing) = 0 Then Return 0
-            Dim totals As ShiftCloseTotals = GetShiftCloseTotals(shiftID)
+            Dim totals As SilaShiftCashTotals = GetShiftCloseTotals(shiftID)
             Return totals.OperatingNet
         Catch
             Return 0
@@ -20,7 +20,7 @@ Partial Public Module SilaShiftService
     End Function
 
     Public Function GetExpectedCash(ByVal shiftID As Long) As Decimal
-        Dim totals As ShiftCloseTotals = GetShiftCloseTotals(shiftID)
+        Dim totals As SilaShiftCashTotals = GetShiftCloseTotals(shiftID)
         Return totals.ExpectedAfterSettlement
     End Function
 
