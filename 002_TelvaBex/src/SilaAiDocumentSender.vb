@@ -615,7 +615,7 @@ Public NotInheritable Class SilaAiDocumentSender
             SilaAiPendingDraftStore.Save(entry)
         ElseIf entry.State = "pending" OrElse entry.State = "partial" Then
             entry.Batch = batch
-            SilaAiPendingDraftStore.Update(entry, "pending")
+            SilaAiPendingDraftStore.Update(entry, "pending", Nothing)
         End If
     End Sub
 
@@ -624,7 +624,7 @@ Public NotInheritable Class SilaAiDocumentSender
     ''' </summary>
     Private Shared Sub CompletePending(p As Pending, state As String)
         Dim entry = SilaAiPendingDraftStore.TryGet(Guid.Parse(p.Token), p.ChatId, p.UserNo, True)
-        If entry IsNot Nothing Then SilaAiPendingDraftStore.Update(entry, state)
+        If entry IsNot Nothing Then SilaAiPendingDraftStore.Update(entry, state, Nothing)
         Dim removed As Pending = Nothing
         _pending.TryRemove(p.Token, removed)
     End Sub

@@ -195,7 +195,7 @@ Public Partial NotInheritable Class SilaInvoiceDocumentPostingService
             Dim saved As SilaManufacturingBatchOutput =
                 savedBatch.Outputs.SingleOrDefault(
                     Function(item As SilaManufacturingBatchOutput) _
-                        item.OutputID = proposed.OutputID
+                        item.OutputLineID = proposed.OutputLineID
                 )
             ' OverheadPercent counts only in ByPercentage mode. The manual amount, the
             ' relative-value flag and the estimated price are compared in every mode.
