@@ -68,6 +68,6 @@ Public NotInheritable Class SilaReferenceLocation
 
     ''' <summary>Whether the server names this computer (a loopback alias or the machine name, any instance).</summary>
     Public Shared Function IsLocalServer(server As String) As Boolean
-        Return SilaBranchOutbox.IsServerPc(New SqlClient.SqlConnectionStringBuilder With {.DataSource = If(server, String.Empty)}.ConnectionString)
+        Return SilaBranchOutboxHost.IsServerPc(New SqlClient.SqlConnectionStringBuilder With {.DataSource = If(server, String.Empty)}.ConnectionString)
     End Function
 End Class
