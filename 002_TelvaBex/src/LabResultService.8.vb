@@ -277,7 +277,7 @@ Partial Public NotInheritable Class LabResultService
         If context Is Nothing Then Throw New ArgumentNullException(NameOf(context))
         ' The field must belong to the template the editor would show. ReadTemplateForEdit runs
         ' its own authorization on a separate connection, and the context is checked again below.
-        If Not ReadTemplateForEdit(context, user).Fields.Any(Function(field) field.FieldId = fieldId) Then
+        If Not ReadTemplateForEdit(context, user).Fields.Any(Function(field) field.IDNumber = fieldId) Then
             Throw New UnauthorizedAccessException("الحقل لا يتبع تحليل المريض.")
         End If
         Using connection = OpenReady(context.ConnectionString)
@@ -318,7 +318,7 @@ Partial Public NotInheritable Class LabResultService
                 Dim fieldId = checkCommand.ExecuteScalar()
                 ' A missing or deleted profile returns Nothing and is refused like a profile from
                 ' another test.
-                If fieldId Is Nothing OrElse Not template.Fields.Any(Function(field) field.FieldId = Convert.ToInt64(fieldId, CultureInfo.InvariantCulture)) Then
+                If fieldId Is Nothing OrElse Not template.Fields.Any(Function(field) field.IDNumber = Convert.ToInt64(fieldId, CultureInfo.InvariantCulture)) Then
                     Throw New UnauthorizedAccessException("طريقة القياس لا تتبع تحليل المريض.")
                 End If
             End Using
