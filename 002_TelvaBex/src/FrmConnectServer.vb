@@ -15,7 +15,7 @@ Public Class FrmConnectServer
         If XtraMessageBox.Show(owner, "سيتم إلغاء ربط هذا الجهاز بالأونلاين والعودة إلى الاتصال المحلي. هل تريد المتابعة؟", "رسـالة", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) <> DialogResult.Yes Then
             Return False
         End If
-        VelratoCloudRuntime.SelectLocalModeAsync(password, Threading.CancellationToken.None).GetAwaiter().GetResult()
+        SilaCloudRuntime.SelectLocalModeAsync(password, Threading.CancellationToken.None).GetAwaiter().GetResult()
         Return True
     End Function
 

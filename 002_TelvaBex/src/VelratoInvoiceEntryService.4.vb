@@ -23,13 +23,13 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         ' The asserted journal covers the modes that post a journal. When
         ' tolerant, a failure to build the journal skips its comparison.
         If asserted.JournalStated AndAlso Not headOnly Then
-            Dim leaving As SilaInvoiceEntryService.VelratoInvoiceApprovalContext = Nothing
-            Dim journal As List(Of SilaInvoiceEntryService.VelratoInvoiceQaidLine) = Nothing
+            Dim leaving As SilaInvoiceEntryService.SilaInvoiceApprovalContext = Nothing
+            Dim journal As List(Of SilaInvoiceEntryService.SilaInvoiceQaidLine) = Nothing
             Try
                 leaving = LoadWebInvoicePostingContext(c, tx, result, cashBoxId)
                 ' The list starts empty, so an invoice that creates no journal is compared as
                 ' having no legs. Every asserted non-stock leg then counts against it.
-                journal = New List(Of SilaInvoiceEntryService.VelratoInvoiceQaidLine)()
+                journal = New List(Of SilaInvoiceEntryService.SilaInvoiceQaidLine)()
                 If ShouldCreateInvoiceQaid(leaving) Then
                     journal = BuildApprovalQaidLines(leaving)
                     AppendWebCommissionLegs(c, tx, leaving, journal, actor)
@@ -213,7 +213,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         End If
 
         Dim expected As New SortedDictionary(Of Integer, Decimal)()
-        For Each assertedLeg As SilaWebRequests.VelratoWebAssertedLeg In asserted.JournalNet
+        For Each assertedLeg As SilaWebRequests.SilaWebAssertedLeg In asserted.JournalNet
             Dim sum As Decimal = 0D
             expected.TryGetValue(assertedLeg.AccountId, sum)
             ' Asserted legs on the same account are summed, so one account may be split over
