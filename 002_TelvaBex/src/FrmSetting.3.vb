@@ -202,7 +202,7 @@ Partial Public Class FrmSetting
         BtnHospitalPharmacyCatalog.Enabled = False
         Try
             Dim result = HospitalBootstrapUi.RunWithProgress(Of HospitalPharmacyImportResult)(
-                Me, "جار استيراد كتالوج الصيدلية...", Function() HospitalPharmacyImportService.Import(connectionString, userID))
+                Me, "جار استيراد كتالوج الصيدلية...", Function() HospitalPharmacyImportService.Apply(connectionString, userID))
             ' The report is written whether or not the import succeeded. An empty path means there
             ' was nothing to write or the write failed.
             Dim reportPath = SaveCatalogReport(result)

@@ -61,7 +61,7 @@ Partial Public Class FrmSilaSyncCenter
         Try
             If TestBranchStatus IsNot Nothing Then Return TestBranchStatus()
             Dim cs = OBJ.SQLconn.ConnectionString
-            Return Await Task.Run(Function() SilaBranchStatus.ReadTable(cs))
+            Return Await Task.Run(Function() SilaBranchStatus.Load(cs))
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             Return SilaBranchStatus.EmptyTable()
         End Try

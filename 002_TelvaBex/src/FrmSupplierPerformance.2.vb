@@ -235,7 +235,7 @@ Partial Public Class FrmSupplierPerformance
         Dim sw = System.Diagnostics.Stopwatch.StartNew()
         Try
             Dim dt = Await System.Threading.Tasks.Task.Run(
-                Function() SilaSupplierPerformanceService.Fetch(filter, conn))
+                Function() SilaSupplierPerformanceService.Load(conn, filter))
             ' Drop this result if the form closed during the fetch or a later search bumped
             ' _version. Binding stale rows would overwrite the newer grid.
             If Me.IsDisposed OrElse version <> _version Then Exit Sub
