@@ -161,6 +161,21 @@ namespace DevExpress.Pdf
 
         public Bitmap CreateBitmap(int pageNumber, int largestEdgeLength) => PdfPageImage.Render(bytes, pageNumber, largestEdgeLength);
 
+        /// <summary>Prints each page, drawn as a bitmap, on the printer the settings name.</summary>
+        public void Print(PdfPrinterSettings settings)
+        {
+            int page = 0;
+            using (var document = new System.Drawing.Printing.PrintDocument { PrinterSettings = settings.Settings })
+            {
+                document.PrintPage += (s, e) =>
+                {
+                    using (var image = CreateBitmap(page + 1, 2000)) e.Graphics.DrawImage(image, e.MarginBounds);
+                    e.HasMorePages = ++page < Document.Pages.Count;
+                };
+                if (Document.Pages.Count > 0) document.Print();
+            }
+        }
+
         public void SaveDocument(string path) { using (var fs = File.Create(path)) SaveDocument(fs); }
         public void SaveDocument(Stream stream)
         {
@@ -230,5 +245,10 @@ namespace DevExpress.Pdf
                 return bmp;
             }
         }
+    }
+
+    public class PdfPrinterSettings
+    {
+        public System.Drawing.Printing.PrinterSettings Settings { get; } = new System.Drawing.Printing.PrinterSettings();
     }
 }

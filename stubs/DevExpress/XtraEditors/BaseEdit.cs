@@ -110,6 +110,7 @@ namespace DevExpress.XtraEditors
         }
         protected bool DisplayUpdating => suppressDisplay > 0;
         protected virtual void UpdateDisplayText(string text) => base.Text = text;
+        public void UpdateDisplayText() => RefreshDisplay();
 
         protected virtual string GetDisplayText(object value)
         {

@@ -242,6 +242,11 @@ namespace DevExpress.XtraTreeList
     public delegate void CellValueChangedEventHandler(object sender, CellValueChangedEventArgs e);
 }
 
+namespace DevExpress.XtraTreeList
+{
+    public enum ShowFilterPanelMode { Default, ShowAlways, Never }
+}
+
 namespace DevExpress.XtraTreeList.Menu
 {
     public enum TreeListMenuType { User, Column, Footer, RowFooter, Node, AutoFilter }

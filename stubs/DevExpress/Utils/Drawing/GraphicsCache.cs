@@ -35,6 +35,7 @@ namespace DevExpress.Utils.Drawing
         }
         public void DrawString(string text, Font font, Brush brush, Rectangle r) => Graphics.DrawString(text, font, brush, r);
         public void DrawString(string text, Font font, Brush brush, Rectangle r, StringFormat format) => Graphics.DrawString(text, font, brush, r, format);
+        public void DrawString(string text, Font font, Brush brush, PointF point, StringFormat format) => Graphics.DrawString(text, font, brush, point, format);
         public void DrawString(string text, Font font, Color color, Rectangle r) => Graphics.DrawString(text, font, GetSolidBrush(color), r);
         public void DrawString(string text, Font font, Color color, Rectangle r, StringFormat format) => Graphics.DrawString(text, font, GetSolidBrush(color), r, format);
         public SizeF CalcTextSize(string text, Font font, StringFormat format, int maxWidth) => Graphics.MeasureString(text, font, maxWidth, format);

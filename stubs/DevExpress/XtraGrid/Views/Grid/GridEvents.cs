@@ -189,6 +189,11 @@ namespace DevExpress.XtraGrid.Views.Base
     public enum ShowButtonModeEnum { Default, ShowAlways, ShowForFocusedRow, ShowForFocusedCell, ShowOnlyInEditor }
 }
 
+namespace DevExpress.XtraGrid.Views.Grid
+{
+    public enum RowVisibleState { Hidden, Visible, Partially }
+}
+
 namespace DevExpress.XtraGrid.Views.Base.ViewInfo
 {
     /// <summary>A view's layout info: its bounds in the grid control.</summary>

@@ -51,7 +51,16 @@ namespace DevExpress.XtraGrid.Views.Grid
         public DrawFocusRectStyle FocusRectStyle { get; set; }
         public ScrollVisibility HorzScrollVisibility { get; set; }
         public GridState State => IsEditing ? GridState.Editing : GridState.Normal;
-        public int GroupCount => Columns.Cast<GridColumn>().Count(c => c.GroupIndex >= 0);
+        /// <summary>Setting it groups by the first columns of the sort order.</summary>
+        public int GroupCount
+        {
+            get => Columns.Cast<GridColumn>().Count(c => c.GroupIndex >= 0);
+            set
+            {
+                var sorted = Columns.Cast<GridColumn>().Where(c => c.SortIndex >= 0).OrderBy(c => c.SortIndex).ToList();
+                for (int i = 0; i < sorted.Count; i++) sorted[i].GroupIndex = i < value ? i : -1;
+            }
+        }
         public bool IsFindPanelVisible { get; private set; }
 
         public event RowCellStyleEventHandler RowCellStyle;
