@@ -120,4 +120,12 @@ Partial Public Class FrmItemJardMemo
         PhysicalKmia.Properties.ReadOnly = Not edit
     End Sub
 
+    ''' <summary>Text search of a loaded memo line: the scan equals its item code or is part of its name.</summary>
+    Private Shared Function SearchBarcode(row As DataRow, scanText As String) As Boolean
+        Dim text As String = If(scanText, "").Trim()
+        If text = "" Then Return False
+        Return String.Equals(Convert.ToString(row("ItemCode")).Trim(), text, StringComparison.OrdinalIgnoreCase) OrElse
+            Convert.ToString(row("ItemName")).IndexOf(text, StringComparison.CurrentCultureIgnoreCase) >= 0
+    End Function
+
 End Class

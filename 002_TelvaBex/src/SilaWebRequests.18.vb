@@ -218,8 +218,7 @@ Partial Public NotInheritable Class SilaWebRequests
         SilaReceiptLifecycle.TransitionWithin(
             c, tx, doc.DocumentID, doc.SheetID, doc.Kind,
             If(post, 1, 0), user.UserNo, BaseCurrency(c, tx),
-            Function(postingContext) CurrentDesktopUserHas(
-                c, tx, user, permissionKey, postingContext))
+            Function(postingContext) user.CanContext(permissionKey, postingContext))
         Return New Outcome With {.State = "done", .SheetID = doc.SheetID,
             .DocumentID = doc.DocumentID, .DocumentNo = doc.DocumentNo,
             .QaidID = doc.QaidID, .Posted = post}

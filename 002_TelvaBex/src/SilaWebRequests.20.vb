@@ -194,7 +194,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' RowNumber is 1-based, while the error paths use the 0-based index.
             lines.Add(New SilaItemJardMemoImportLine With {.RowNumber = n + 1, .ItemID = itemId, .UnitID = unitId, .PhysicalQty = physical, .SlahiaDateText = expiry, .ItemCost = Nothing, .Note = Text(o, "note", 300, p & "note")})
         Next
-        RunAsWebUser(c, tx, user, connectionString, Sub() SilaItemJardMemo.ImportJardLines(session, lines, sourceKind), BatchCountRejectedCode)
+        RunAsWebUser(c, tx, user, connectionString, Sub() SilaItemJardMemoService.SaveLinesBatch(session, lines, sourceKind), BatchCountRejectedCode)
         Return New Outcome With {.SheetID = Convert.ToInt64(row("SheetID")), .DocumentID = session, .State = "done", .HistoryText = "حفظ سطور جرد من سيلا ويب", .HistoryDocumentID = 0L}
 
     End Function
