@@ -265,7 +265,7 @@ Partial Public Class FrmFatora
     Private Function MarbleCompanyGuard(ByVal connection As String, ByVal actor As Long, ByVal scope As String) As Action
         Return Sub()
                    If Not String.Equals(OBJ.SQLconn.ConnectionString, connection, StringComparison.Ordinal) OrElse
-                      UsersLoginForm.UserID <> actor OrElse VelratoWorkspaceAuthorizationService.CurrentScopeIdentity() <> scope Then
+                      CLng(OBJ.ToDec(User)) <> actor OrElse VelratoWorkspaceAuthorizationService.CurrentScopeIdentity() <> scope Then
                        Throw New InvalidOperationException("حوكمة الرخام: تغيّرت جلسة الشركة قبل اكتمال الحفظ.")
                    End If
                End Sub

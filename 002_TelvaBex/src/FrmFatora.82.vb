@@ -79,7 +79,7 @@ Partial Public Class FrmFatora
         Dim currentContextIDSync As Integer = _manufacturingBatchReadVersion
         Dim statementsSync As String() = statements.ToArray()
         Dim assignedOutputLineIDSync As Long = ManufacturingBatchAssignedOutputLineID
-        Dim snapshotSync As VelratoManufacturingBatchDocument = ManufacturingBatchSnapshot
+        Dim snapshotSync As String = ManufacturingBatchSnapshot
         Try
             Dim documentOwner As VelratoManufacturingBatchDocument
             If useAsyncIO Then
@@ -121,7 +121,7 @@ Partial Public Class FrmFatora
         Dim documentTypeSync As Long = CLng(DocumentType_Sheet)
         Dim currentContextIDSync As Integer = _manufacturingBatchReadVersion
         Dim assignedOutputLineIDSync As Long = ManufacturingBatchAssignedOutputLineID
-        Dim snapshotSync As VelratoManufacturingBatchDocument = ManufacturingBatchSnapshot
+        Dim snapshotSync As String = ManufacturingBatchSnapshot
         ' The current culture is cloned here so that the background thread formats inserted values
         ' with the user's culture rather than its own.
         Dim currentCultureSync As CultureInfo = CType(CultureInfo.CurrentCulture.Clone(), CultureInfo)

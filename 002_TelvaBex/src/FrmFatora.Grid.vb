@@ -175,7 +175,7 @@ Partial Public Class FrmFatora
                                                   NewDimensionValue As Decimal,
                                                   TempItemName As String)
         Await RunTrackedUserItemEntryAsync(
-            Function() UpdateGridDimensionAsync(True, TempItemID, TempIDNumber, ColFieldName, ColCaption,
+            Function() UpdateGridDimensionFromUserAsync(True, TempItemID, TempIDNumber, ColFieldName, ColCaption,
                                                 OldDimensionValue, NewDimensionValue, TempItemName))
     End Sub
 

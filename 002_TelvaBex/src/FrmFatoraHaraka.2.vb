@@ -177,7 +177,7 @@ Partial Public Class FrmFatoraHaraka
             _reportFooterPresenter = New VelratoInventoryReportFooterPresenter(GridView1, ReportStatisticsHost)
             _reportFooterPresenter.Attach(colDocumentDateTime)
             Dim connectionString As String = TelvaBexModule.OBJ.SQLconn.ConnectionString
-            Dim reportNumbers As ISilaNumberCapture = VelratoNumberFormat.Capture(connectionString)
+            Dim reportNumbers As VelratoNumberFormat.Snapshot = VelratoNumberFormat.Capture(connectionString)
             _reportFooterPresenter.ConfigureCapturedNumbers(reportNumbers, Function() TelvaBexModule.Obj.LCID = 1033)
             _reportNumberGrid = VelratoNumberDisplayHooks.AttachGridCaptured(
                 Me,
