@@ -465,7 +465,7 @@ Partial Public Class FrmFatora
                 Dim history = CaptureUserHistoryEntry(
                     sheet, invoice, "تعديل مصاريف الفاتورة",
                     "حفظ بنود المصاريف وطريقة تحميلها على المخزون")
-                Task.Run(Sub() SilaItemMergeService.PublishHistory(connection, history))
+                Task.Run(Sub() SilaStockMutationSql.PublishHistory(connection, history))
             End If
         Catch
         End Try
