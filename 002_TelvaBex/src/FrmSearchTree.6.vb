@@ -361,7 +361,7 @@ Partial Public Class FrmSearchTree
                     If IsAccountResultAvailable(CLng(focusedTreeId)) Then
                         ' When a financial-only pick lands on an eligible sub-ledger control
                         ' account, it is returned as a party selection with party ID 0.
-                        If FinancialAccountsOnly AndAlso _subLedgerScope IsNot Nothing AndAlso VelratoPartyLinkService.EligibleControls(_subLedgerScope, SubLedgerRole, SubLedgerTypeHint).Any(Function(control) control.AccountID = CLng(focusedTreeId)) Then
+                        If FinancialAccountsOnly AndAlso _subLedgerScope IsNot Nothing AndAlso VelratoPartyLinkService.EligibleControls(_subLedgerScope, SubLedgerRole, SubLedgerTypeHint).Any(Function(control) control.TreeID = CLng(focusedTreeId)) Then
                             SelectPendingParty(0, Convert.ToString(GridView1.GetFocusedRowCellValue(colTreeName)), CLng(focusedTreeId))
                             Me.Close()
                             Return

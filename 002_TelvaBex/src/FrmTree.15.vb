@@ -131,7 +131,7 @@ Partial Public Class FrmTree
     Friend Async Function IsChartPrintPublishableAsync(document As ChartScopedPrintDocument) As Task(Of Boolean)
         If Not ChartPrintContextCurrent(document) Then Return False
         If document.Proof IsNot Nothing AndAlso
-            Not Await Task.Run(Function() SilaScopedAccountBalance.IsProofCurrent(document.Proof)) Then
+            Not Await Task.Run(Function() SilaScopedAccountBalance.IsCurrentRequest(document.Proof)) Then
             Return False
         End If
         ' The context is checked again because it can change while the proof is checked off the UI

@@ -374,7 +374,7 @@ OrElse Not isDebitSide AndAlso FormType_Number = 9) Then
         Dim treeNameEdit = If(isDebitSide, TreeName_ma, TreeName_da)
         Dim partyEdit = If(isDebitSide, PartyName_ma, PartyName_da)
 
-        Dim hasEligibleControl As Boolean = VelratoPartyLinkService.EligibleControls(VelratoSubLedgerPickPolicy.ResolveFor(OBJ.SQLconn.ConnectionString, VelratoSubLedgerPickRole.General, "", ""), VelratoSubLedgerPickRole.General, "").Any(Function(control) control.ControlTreeID = selectedSide.ControlTreeID)
+        Dim hasEligibleControl As Boolean = VelratoPartyLinkService.EligibleControls(VelratoSubLedgerPickPolicy.ResolveFor(OBJ.SQLconn.ConnectionString, VelratoSubLedgerPickRole.General, "", ""), VelratoSubLedgerPickRole.General, "").Any(Function(control) control.TreeID = selectedSide.ControlTreeID)
         Dim roots As Long() = ReceiptBookRoots(isDebitSide)
 
         If hasEligibleControl AndAlso roots.Length > 0 AndAlso Not SilaFinancialTxnRights.CanOverrideBookGroup(OBJ.SQLconn.ConnectionString, OBJ.ToDec(User)) Then
