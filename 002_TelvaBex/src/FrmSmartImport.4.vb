@@ -161,7 +161,7 @@ Partial Public Class FrmSmartImport
         If missing.Count > 0 Then
             XtraMessageBox.Show("الأعمدة الإلزامية غير مربوطة: " & String.Join("، ", _
                                 (From c In _engine.Profile.Columns
-                                 Where c.Required AndAlso missing.Contains(c.Name, StringComparer.OrdinalIgnoreCase)
+                                 Where c.Required AndAlso missing.Contains(c.FieldName, StringComparer.OrdinalIgnoreCase)
                                  Select c.Caption).ToArray()) & vbCrLf & "يمكنك إكمالها يدوياً في الشبكة.",
                                 "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
