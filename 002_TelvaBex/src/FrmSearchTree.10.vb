@@ -50,7 +50,7 @@ Partial Public Class FrmSearchTree
         Else
             EnsureSubLedgerScope()
         End If
-        SilaAccountQuickActions.AttachGrid(GridView1, "TreeID", "TreeName", AddressOf BuildAccountQuickActionContext, Nothing)
+        SilaAccountQuickActions.AttachGrid(GridView1, "TreeID", "TreeName", AddressOf CreateQuickActionContext, Nothing)
         ' Buffered mode raises EditValueChanged only after typing pauses for the delay, not on
         ' each keystroke.
         TxtSearch.Properties.EditValueChangedFiringMode = EditValueChangedFiringMode.Buffered

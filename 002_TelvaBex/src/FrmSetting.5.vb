@@ -279,7 +279,7 @@ Partial Public Class FrmSetting
             Dim state As HospitalBootstrapState = HospitalBootstrapUi.RunWithProgress(
                 Of HospitalBootstrapState)(Me,
                                            "جار فحص حالة الإعداد الطبي...",
-                                           Function() HospitalBootstrapUi.ReadState(connection))
+                                           Function() HospitalBootstrapService.GetState(connection))
             ' Setup is skipped when the base is already in place and was built from the current
             ' template version.
             If Not state Is Nothing AndAlso state.BaseReady AndAlso
