@@ -1,8 +1,5 @@
-Imports System.Management
 Imports System.Net
 Imports System.Net.Sockets
-Imports System.Security.Cryptography
-Imports System.Text
 
 ''' <summary>
 ''' This machine's serial, its public-address details and the wait picture's switches, written from their
@@ -11,26 +8,9 @@ Imports System.Text
 Namespace UserInfo
 
     Public Module Machine_Serial
-        ''' <summary>
-        ''' SHA-256 over the machine name and the processor and board serials WMI reports (none where WMI is
-        ''' not there), as four groups of four hex digits.
-        ''' </summary>
+        ''' <summary>This machine's fingerprint, the one PrivaFen's FingerPrint gives.</summary>
         Public Function Value() As String
-            Dim parts As New List(Of String) From {Environment.MachineName}
-            For Each item In {({"Win32_Processor", "ProcessorId"}), ({"Win32_BaseBoard", "SerialNumber"})}
-                Try
-                    Using searcher As New ManagementObjectSearcher("SELECT " & item(1) & " FROM " & item(0))
-                        For Each mo As ManagementObject In searcher.Get()
-                            parts.Add(Convert.ToString(mo(item(1))).Trim())
-                        Next
-                    End Using
-                Catch ex As Exception
-                End Try
-            Next
-            Using sha As SHA256 = SHA256.Create()
-                Dim hex = BitConverter.ToString(sha.ComputeHash(Encoding.UTF8.GetBytes(String.Join("|", parts)))).Replace("-", "")
-                Return String.Join("-", Enumerable.Range(0, 4).Select(Function(i) hex.Substring(i * 4, 4)))
-            End Using
+            Return New PrivaFen.SecurityLibalary.FingerPrint().Value()
         End Function
     End Module
 
