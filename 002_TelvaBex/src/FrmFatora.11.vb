@@ -405,7 +405,7 @@ Partial Public Class FrmFatora
     Private Function RunPostingOffUiThreadCore(Of T)(ByVal work As Func(Of T)) As T
         Dim callerCulture = Thread.CurrentThread.CurrentCulture
         Dim callerUICulture = Thread.CurrentThread.CurrentUICulture
-        Dim relay As New ValuationProgressRelay(Me, Thread.CurrentThread.CurrentUICulture)
+        Dim relay As New ValuationProgressRelay(Me, Nothing)
         ' The worker runs with the caller's culture and UI culture, so parsing and formatting
         ' match the form.
         Dim boundedWork As Func(Of T) = Function()

@@ -91,7 +91,7 @@ Partial Public Class FrmFatora
                     Dim requiredNamesWidth = CInt(completedNamesWidth / 0.9)
                     Dim minimumNamesRight = requiredNamesWidth - (siticonePanel1.Left\2 + completedNamesWidth)
                     completedNamesRight = Math.Max(completedNamesRight, minimumNamesRight)
-                    siticonePanel1.ClientSizeAdjust.Width = (completedNamesRight - siticonePanel1.Left) * 1.1
+                    siticonePanel1.Width = (completedNamesRight - siticonePanel1.Left) * 1.1
                     siticoneNameButtonSave.Width = completedNameWidth
                     siticoneNameButtonSaveFatora.Width = completedNameWidth
                     ' With the numbers above the cancel button becomes 186 - 90 - 6 = 90.

@@ -185,4 +185,326 @@ Partial Public Class FrmFatora
         Await UpdateGridQuantityFromUserAsync(itemId, idNumber, newQuantity - currentInvoiceQuantity, newQuantity)
     End Function
 
+    ' The entry session's busy strip: the save and cancel name buttons and their panel, which the
+    ' busy timer sizes while an item entry runs.
+    Friend ReadOnly siticonePanel1 As New Panel
+    Friend ReadOnly siticoneNameButtonSave As New Button
+    Friend ReadOnly siticoneNameButtonSaveFatora As New Button
+    Friend ReadOnly siticoneNameButtonCancelFatora As New Button
+
+    ' SetItemMelsavelLegacyLoop's worker: the stock rebuild (azs) with the values captured on the UI
+    ' thread; the rebuild then refreshes the costs itself.
+    Private Function SetItemMelsavelCoreAsync(selectedItem As Long, selectedStore As Long, calcDocumentWait As Boolean, skip As Integer,
+                                              invoice As Object, sheet As Object, store As Object, toStore As Object, formType As Long, productItem As Object) As Task
+        Dim reader As New SilaDataAccess
+        reader.SQLconn.ConnectionString = OBJ.SQLconn.ConnectionString
+        Dim rebuild As New azs With {.viy = skip, .viz = invoice, .vja = sheet, .vjb = selectedItem, .vjc = reader, .vjd = calcDocumentWait,
+                                     .vje = store, .vjf = toStore, .vjg = selectedStore, .vjh = formType, .vji = productItem, .vjj = Me}
+        rebuild.SetItemMelsavelLegacyLoop()
+        Return Task.CompletedTask
+    End Function
+
+    ' SetItemCost's worker: refreshes the cost of the document's items (SetItemCostClosure).
+    Private Function SetItemCostCoreAsync(selectedInvoice As Long, selectedItem As Long, userId As Object, locked As Boolean, formType As Long,
+                                          invoice As Object, productItem As Object, sheet As Object, costAsPurchasePrice As Boolean, connectionString As String) As Task
+        Dim reader As New SilaDataAccess
+        reader.SQLconn.ConnectionString = connectionString
+        Dim refresh As New SetItemCostClosure(Nothing) With {
+            .FatoraIdValue = userId, .IsEditMode = locked, .FormTypeNumber = formType, .FatoraId = selectedInvoice, .DocIdValue = invoice,
+            .DocumentType = sheet, .ProductionItemId = selectedItem, .DataAccess = reader, .ConnectionString = connectionString,
+            .RefreshUnits = costAsPurchasePrice, .ManufacturedItemId = productItem, .FatoraForm = Me}
+        refresh.RefreshItemCosts()
+        Return Task.CompletedTask
+    End Function
+
+    ' Shows a saved invoice of this screen's book again (after a change written outside the
+    ' grid); focusLine, when above 0, is the line focused after the load.
+    Friend Sub LoadFatora(invoice As Long, focusLine As String, sheet As Long)
+        If invoice <= 0 OrElse sheet <> CLng(DocumentType_Sheet) Then Return
+        FatoraID.Text = invoice.ToString(Globalization.CultureInfo.InvariantCulture)
+        FatoraID_KeyDown(Nothing, Nothing)
+        If OBJ.ToDec(focusLine, Nothing) > 0 Then FocusRowByID(CInt(OBJ.ToDec(focusLine, Nothing)))
+    End Sub
+
+    ' The payment-form preference read after an invoice loads: read on a pool thread, then the
+    ' "show payment form" box follows the saved preference while the same invoice is shown.
+    Friend NotInheritable Class FatoraLoadBackgroundWork
+        Public UiOwner As FrmFatora
+        Public InvoiceId As Long
+        Public DocumentType As Long
+        Public ConnectionString As String
+        Public ShowSadadForm As Boolean
+
+        Public Function ResolvePaymentPreference() As VelratoInvoicePaymentPreference
+            Return VelratoInvoicePaymentPreference.Read(ConnectionString, InvoiceId, DocumentType)
+        End Function
+
+        Public Sub ApplyPaymentPreference(read As Task(Of VelratoInvoicePaymentPreference))
+            If read.IsFaulted OrElse read.IsCanceled OrElse read.Result Is Nothing Then Return
+            Dim wanted = read.Result.ShowPaymentForm
+            If wanted = ShowSadadForm OrElse UiOwner.IsDisposed OrElse Not UiOwner.IsHandleCreated Then Return
+            UiOwner.BeginInvoke(New Action(Sub()
+                                               If CLng(OBJ.ToDec(UiOwner.FatoraID.Text, Nothing)) = InvoiceId AndAlso CLng(UiOwner.DocumentType_Sheet) = DocumentType Then UiOwner.ChShowSadadForm.Checked = wanted
+                                           End Sub))
+        End Sub
+    End Class
+
+    ' The item save behind the entry box, the save button, the copies and the importers. The first
+    ' save of a new invoice stores its header; with no item on the form (ItemID empty) that is all
+    ' it does. Otherwise the line on the form is stored (held as a two-trip entry where the invoice
+    ' allows it), its gift lines follow, and the grid, totals and notes are refreshed. A rejection
+    ' goes to the running smart import instead of a dialog.
+    Private Async Function SaveItemCoreAsync(useAsyncHeader As Boolean, skipSearchItem As Boolean, itemRow As DataRow) As Task
+        _itemSaveAttemptedDuringOperation = True
+        If DonDocumentLable.Visible OrElse (OBJ.ToDec(FatoraID.Text, Nothing) > 0 AndAlso OBJ.ToDec(DocumentWait.Text, Nothing) <> 1) Then
+            If Not SmartImportRejectLine("المستند معتمد ولا يقبل التعديل.") Then NotifyLockedEditAttempt()
+            Return
+        End If
+        If OBJ.ToDec(FatoraID.Text, Nothing) <= 0 AndAlso Not Await CreateInvoiceHeaderAsync(useAsyncHeader) Then Return
+        Dim itemId = CLng(OBJ.ToDec(ItemID.Text, Nothing))
+        If itemId = 0 Then Return
+
+        Dim quantity As Decimal = OBJ.ToDec(FatoraKmia.Text, Nothing)
+        If OBJ.ToDec(UnitID.Text, Nothing) = 0 OrElse quantity <= 0 Then
+            If Not SmartImportRejectLine("الوحدة أو الكمية غير صحيحة.") Then XtraMessageBox.Show(Me, "الـرجـاء إدخـال الوحـدة والكميـة", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Return
+        End If
+        ' The base quantity is the unit factor times the entered quantity (12 per unit x 3 = 36).
+        Dim unitFactor As Decimal = OBJ.ToDec(UnitKmia.Text, Nothing)
+        Dim baseQuantity As Decimal = If(unitFactor = 0D, quantity, unitFactor * quantity)
+        If Not Await CheackItemMelsavelAsync(useAsyncHeader, itemId, baseQuantity, itemRow) Then
+            If SmartImportRejectLine("لا يـوجد رصـيد كـافي لـهذا الصنــف في المخـزن") Then Return
+            If Not IsNothing(UserDr) AndAlso OBJ.ToDec(UserDr("UserSkipItemMelsavel")) = 0 Then
+                XtraMessageBox.Show("لا يـوجد رصـيد كـافي لـهذا الصنــف في المخـزن", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Return
+            ElseIf XtraMessageBox.Show("تـحذير نـفـاذ الكميـة, هـل تريد الإستمرار ؟", "رسـالة", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.No Then
+                Return
+            End If
+        End If
+
+        ' The stock side follows the form type, as BuildKmiaShraPayStatements sets it.
+        Dim formType = CInt(FormType_Number)
+        Dim paysOut = {1, 4, 5, 10, 14, 15, 17}.Contains(formType)
+        Dim takesIn = {2, 3, 6, 13, 16, 18}.Contains(formType)
+        Dim price As Decimal = OBJ.ToDec(CurrSar.Text, Nothing)
+        Dim rate As Decimal = OBJ.ToDec(CurrSarf.Text, Nothing)
+        Dim itemNameText = ItemName.Text.Trim()
+        Dim expiry As String = If(IsDate(SlahiaDate.Text.Trim), ", SlahiaDate=" & Format(CDate(SlahiaDate.Text), "yyyy-MM-dd"), "")
+        Dim fields = SilaDataAccess.WithGeneratedExpiryField(
+            SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                {"FatoraID", OBJ.ToDec(FatoraID.Text)}, {"DocumentType", DocumentType_Sheet}, {"TreeCostID", OBJ.ToDec(TreeCostID.Text)},
+                {"ItemID", itemId}, {"ItemName", itemNameText}, {"UnitID", OBJ.ToDec(UnitID.Text)}, {"UnitKmia", unitFactor},
+                {"FatoraKmia", quantity}, {"Kmia", baseQuantity}, {"KmiaShra", If(takesIn, baseQuantity, 0D)}, {"KmiaPay", If(paysOut, baseQuantity, 0D)},
+                {"CurrSar", price}, {"Sar", price * rate}, {"Sum", OBJ.ToDec(Sum.Text)}, {"ItemCost", OBJ.ToDec(ItemCost.Text)},
+                {"RecNote", Format(Now, "yyMMddHHmmss")}, {"CurrID", OBJ.ToDec(CurrID.Text)}, {"CurrSarf", rate},
+                {"StoreID", OBJ.ToDec(StoreID.Text)}, {"IsEntajRow", 0}, {"HideRow", 0}
+            }, SilaDimensionTags.QaidFragment(ProjectID.Text, BranchID.Text, ProjectItemID.Text)),
+            expiry)
+        Dim historyText = "إضافة صنف: [ " & itemId & " - " & itemNameText & " ]  في [ " & LblTitel.Text & " ] رقم: [ " & OBJ.ToDec(FatoraID.Text) & " ]  الكمية: [ " & quantity & " ]  عند الساعة: " & Now & " "
+
+        If TwoTripItemEntryEligible(useAsyncHeader) Then
+            ' Nothing: the entry was not held and the plain insert below runs; "": held; else the error.
+            Dim tripError = Await TryBeginTwoTripItemEntryAsync(fields)
+            If tripError IsNot Nothing Then
+                If tripError <> "" Then
+                    If Not SmartImportRejectLine(tripError) Then FrmVelratoErrorDetails.ShowFailure("لم يُحفظ الصنف: " & tripError, New InvalidOperationException(tripError), "FrmFatora.SaveItemCoreAsync", Me, tripError, "")
+                    Return
+                End If
+                _completedNativeItemSaves += 1
+                SetUserHistory(DocumentType_Sheet, OBJ.ToDec(FatoraID.Text), "إضافة صنف", historyText)
+                Try
+                    ClearItemDetails(False)
+                    If Not ApplyTwoTripEntryDisplay(_twoTripEntry) Then
+                        Await FinishTwoTripItemEntryAsync()
+                        Return
+                    End If
+                    Await EditTblFatoraCoreAsync(useAsyncHeader, 1, True)
+                    If _twoTripEntry IsNot Nothing OrElse _twoTripNeedsGridReload Then Await FinishTwoTripItemEntryAsync()
+                Finally
+                    FinishTwoTripItemEntryNow()
+                End Try
+                If OBJ.ToDec(ProgDr.Item("AutoFatoraTempShra"), Nothing) = 1 Then SetItemMelsavel(itemId, 0L, True)
+                Return
+            End If
+        End If
+
+        ERR = Await AddItemEntryFieldRowAsync(useAsyncHeader, "TblFatoraHaraka", fields)
+        If ERR.Trim <> "" Then
+            If Not SmartImportRejectLine("لم يُحفظ الصنف: " & ERR.Trim()) Then ShowWriterRefusal("FrmFatora.SaveItemCoreAsync", ERR, "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.")
+            Return
+        End If
+        _completedNativeItemSaves += 1
+        SetUserHistory(DocumentType_Sheet, OBJ.ToDec(FatoraID.Text), "إضافة صنف", historyText)
+        If OBJ.ToDec(ProgDr("AllowGift"), Nothing) = 1 AndAlso (FormType_Number = 1 Or FormType_Number = 5) AndAlso Await GiftLinkColumnReadyAsync(useAsyncHeader) Then
+            Dim lineId = CLng(OBJ.ToDec(Await GetItemEntryValueAsync(useAsyncHeader,
+                "SELECT MAX(IDNumber) AS IDNumber FROM TblFatoraHaraka WHERE FatoraID=" & CLng(OBJ.ToDec(FatoraID.Text, Nothing)) & " AND DocumentType=" & CLng(OBJ.ToDec(DocumentType_Sheet, Nothing)) & " AND ItemID=" & itemId, "IDNumber"), Nothing))
+            ERR = Await SyncGiftLinesAsync(useAsyncHeader, lineId, itemId, quantity, New List(Of VelratoUserHistoryBatchEntry))
+        End If
+        ClearItemDetails(False)
+        FillGrid("", -1, False, FatoraGridRefreshMode.AppendNewRows)
+        If useAsyncHeader AndAlso Not Await _gridPresentationTask Then Return
+        Await EditTblFatoraCoreAsync(useAsyncHeader, 1, True)
+        Await ApplyItemNisbaToFatoraAsync(useAsyncHeader, itemId, itemNameText)
+        If OBJ.ToDec(ProgDr.Item("AutoFatoraTempShra"), Nothing) = 1 Then SetItemMelsavel(itemId, 0L, True)
+        ' Unless the caller goes on with its own entry, the entry box is ready for the next item.
+        If Not skipSearchItem AndAlso ItemBarcode.CanFocus Then ItemBarcode.Select()
+    End Function
+
+    ' Stores the header of a new invoice: a number from the book's number table, then the TblFatora
+    ' row from the screen's fields, as the manufacturing draft header is stored. On failure the
+    ' number is taken back off the screen.
+    Private Async Function CreateInvoiceHeaderAsync(useAsyncWriter As Boolean) As Task(Of Boolean)
+        If Not PrepareShiftForSave() Then Return False
+        Using BeginProgrammaticUpdate(False)
+            Del.Text = "0"
+            DocumentWait.Text = "1"
+            DocumentType.Text = CLng(OBJ.ToDec(DocumentType_Sheet, Nothing)).ToString(Globalization.CultureInfo.InvariantCulture)
+            SaveUser.Text = User
+            SaveDate.Text = Format(Now, SysDateFormat)
+            SaveTime.Text = Format(Now, "HH:mm:ss")
+            If OBJ.ToDec(CurrSarf.Text, Nothing) <= 0 Then CurrSarf.Text = "1.0000"
+            If OBJ.ToDec(CurrID.Text, Nothing) <= 0 Then CurrID.Text = CLng(OBJ.ToDec(SysCurrID, Nothing)).ToString(Globalization.CultureInfo.InvariantCulture)
+            If DocumentDate.EditValue Is Nothing Then DocumentDate.EditValue = Date.Today
+        End Using
+        Dim header = Await AddItemEntryIdentityRowAsync(useAsyncWriter, TblFatoraNo, "FatoraID", CLng(OBJ.ToDec(User, Nothing)))
+        Dim failure As String = header.ErrorMessage
+        If String.IsNullOrWhiteSpace(failure) Then
+            Using BeginProgrammaticUpdate(False)
+                FatoraID.Text = header.Identity.ToString(Globalization.CultureInfo.InvariantCulture)
+                If DocumentNo.Text.Trim = "" Then DocumentNo.Text = FatoraID.Text
+            End Using
+            Dim context = CaptureFatoraJournalContext()
+            Dim committed As DataRow = Nothing
+            Dim keep As Action(Of DataRow) = Sub(row) committed = row
+            failure = If(useAsyncWriter, Await OBJ.AddNewRowByTableNameAsync("TblFatora", Me, keep), OBJ.AddNewRowByTableNameCached("TblFatora", Me, keep))
+            If String.IsNullOrWhiteSpace(failure) Then
+                RememberInvoiceOriginalHeader(committed, context)
+                is_Dirty = True
+                Return True
+            End If
+        End If
+        Using BeginProgrammaticUpdate(False)
+            FatoraID.Text = ""
+        End Using
+        If Not SmartImportRejectLine("لم يُحفظ رأس المستند: " & failure) Then ShowWriterRefusal("FrmFatora.CreateInvoiceHeaderAsync", failure, "تعذر حفظ رأس المستند. راجع البيانات ثم أعد المحاولة.")
+        Return False
+    End Function
+
+    ' Copies the shown invoice into a new waiting invoice: "CopyFatora" into the given book (or one
+    ' the user picks when none is given), "ConvertToFatoraPay" and "FinalFatoraPay"/"FinalFatoraShra"
+    ' into a book of the given form type. Header and lines take the new number, book and save stamp,
+    ' each line's stock side follows the target type, then marble details and expenses follow
+    ' (FinishInvoiceCopy). The new invoice opens in a screen of its own.
+    Friend Sub SaveNewFatora(mode As String, targetFormType As Long, targetSheet As Long)
+        Dim sourceInvoice = CLng(OBJ.ToDec(FatoraID.Text, Nothing))
+        Dim sourceSheet = CLng(OBJ.ToDec(DocumentType_Sheet, Nothing))
+        If sourceInvoice <= 0 OrElse sourceSheet <= 0 Then Return
+        If targetSheet = 0 Then targetSheet = PickCopyBook(targetFormType)
+        If targetSheet = 0 Then Return
+        Dim userNo = CLng(OBJ.ToDec(User, Nothing))
+        Dim newInvoice As Long
+        Dim sourceLines As New List(Of Long), sourceItems As New List(Of Long)
+        Try
+            Using con As New SqlClient.SqlConnection(OBJ.SQLconn.ConnectionString)
+                con.Open()
+                Using tx = con.BeginTransaction()
+                    Dim book = ReadCopyTable(con, tx, "SELECT DocumentType, TblNoName FROM TblSheet WHERE Del<>1 AND SheetID=@p0", targetSheet)
+                    If book.Rows.Count = 0 Then Throw New InvalidOperationException("يجـب إخـتـيار دفـتـر أولا")
+                    targetFormType = CLng(OBJ.ToDec(book.Rows(0)("DocumentType"), Nothing))
+                    Using numberCommand As New SqlClient.SqlCommand("INSERT INTO [" & CStr(book.Rows(0)("TblNoName")).Replace("]", "]]") & "](SaveUser) VALUES(@user); SELECT CAST(SCOPE_IDENTITY() AS bigint)", con, tx)
+                        numberCommand.Parameters.AddWithValue("@user", userNo)
+                        newInvoice = CLng(numberCommand.ExecuteScalar())
+                    End Using
+                    Dim stamp As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
+                        {"FatoraID", newInvoice}, {"DocumentType", targetSheet}, {"DocumentWait", 1}, {"Del", 0}, {"QaidID", 0},
+                        {"SaveUser", userNo}, {"SaveDate", Format(Now, SysDateFormat)}, {"SaveTime", Format(Now, "HH:mm:ss")}, {"FatoraBusy", 0}}
+                    Dim header = ReadCopyTable(con, tx, "SELECT * FROM TblFatora WHERE FatoraID=@p0 AND DocumentType=@p1", sourceInvoice, sourceSheet)
+                    If header.Rows.Count <> 1 Then Throw New DBConcurrencyException("تعذر التقاط رأس المستند المحفوظ.")
+                    stamp("DocumentNo") = newInvoice.ToString(Globalization.CultureInfo.InvariantCulture)
+                    InsertCopiedRow(con, tx, "TblFatora", header.Rows(0), stamp)
+                    stamp.Remove("DocumentNo")
+                    ' The stock side follows the target type (see BuildKmiaShraPayStatements).
+                    Dim paysOut = {1L, 4L, 5L, 10L, 14L, 15L, 17L}.Contains(targetFormType)
+                    Dim takesIn = {2L, 3L, 6L, 13L, 16L, 18L}.Contains(targetFormType)
+                    For Each line As DataRow In ReadCopyTable(con, tx, "SELECT * FROM TblFatoraHaraka WHERE FatoraID=@p0 AND DocumentType=@p1 ORDER BY IDNumber", sourceInvoice, sourceSheet).Rows
+                        sourceLines.Add(CLng(OBJ.ToDec(line("IDNumber"), Nothing)))
+                        sourceItems.Add(CLng(OBJ.ToDec(line("ItemID"), Nothing)))
+                        Dim quantity = OBJ.ToDec(line("Kmia"), Nothing)
+                        stamp("KmiaShra") = If(takesIn, quantity, 0D)
+                        stamp("KmiaPay") = If(paysOut, quantity, 0D)
+                        InsertCopiedRow(con, tx, "TblFatoraHaraka", line, stamp)
+                    Next
+                    tx.Commit()
+                End Using
+            End Using
+        Catch ex As Exception
+            FrmVelratoErrorDetails.ShowFailure("تعذر نسخ المستند؛ لم يُحفظ شيء.", ex, "FrmFatora.SaveNewFatora", Me, ex.GetBaseException().Message, "")
+            Return
+        End Try
+        Dim notice = FinishInvoiceCopy(sourceLines, sourceItems, newInvoice, targetSheet, targetFormType)
+        SetUserHistory(targetSheet, newInvoice, mode, mode & ": [ " & LblTitel.Text & " ] رقم: [ " & sourceInvoice & " ] إلى رقم: [ " & newInvoice & " ]  عند الساعة: " & Now & " ")
+        If notice <> "" Then XtraMessageBox.Show(Me, notice, "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        Dim copy As New FrmFatora With {.DocumentType_Sheet = targetSheet, .SelectedFatoraID = newInvoice, .MinimizeBox = False}
+        copy.Show()
+    End Sub
+
+    ' The book a copy goes to: the only book of the form type, or the one the user picks (any type
+    ' when formType is 0), among the books the user's group may use. 0 when none.
+    Private Function PickCopyBook(formType As Long) As Long
+        Dim filter = " FROM TblSheet WHERE Del<>1" & If(formType <> 0, " AND DocumentType=@type", "") & VelratoBranchScope.BookCondition("BranchID") &
+                     If(OBJ.ToDec(User, Nothing) <> 0, " AND SheetID IN (SELECT SheetID FROM TblGroupAndSheet WHERE GroupNo=(SELECT GroupNo FROM TblUser WHERE UserNo=@user))", "")
+        Dim parameters As Func(Of List(Of SqlClient.SqlParameter)) = Function() New List(Of SqlClient.SqlParameter) From {
+            New SqlClient.SqlParameter("@type", formType), New SqlClient.SqlParameter("@user", CLng(OBJ.ToDec(User, Nothing)))}
+        Dim books As DataTable
+        Using con As New SqlClient.SqlConnection(OBJ.SQLconn.ConnectionString), command As New SqlClient.SqlCommand("SELECT SheetID" & filter, con)
+            command.Parameters.AddRange(parameters().ToArray())
+            books = New DataTable
+            Using adapter As New SqlClient.SqlDataAdapter(command)
+                adapter.Fill(books)
+            End Using
+        End Using
+        If books.Rows.Count = 0 Then
+            XtraMessageBox.Show("لا يـوجد دفـاتر لإختيـارها, يجـب إنشاء دفاتـر أولا", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Return 0
+        End If
+        If books.Rows.Count = 1 Then Return CLng(OBJ.ToDec(books.Rows(0)("SheetID"), Nothing))
+        Using picker As New FrmSearch
+            picker.Query = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5" & filter & " ORDER BY SheetID"
+            picker.QueryParameters = parameters()
+            picker.GridView1.Columns.ColumnByName("colName").Caption = "اسـم الدفتر"
+            picker.Height = 400
+            picker.Text = "الـرجـاء إخـتـيـار دفـتـر"
+            picker.ShowDialog(Me)
+            Return picker.ReturnedNo
+        End Using
+    End Function
+
+    Private Shared Function ReadCopyTable(con As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, sql As String, ParamArray values As Object()) As DataTable
+        Using command As New SqlClient.SqlCommand(sql, con, tx), adapter As New SqlClient.SqlDataAdapter(command)
+            For index = 0 To values.Length - 1
+                command.Parameters.AddWithValue("@p" & index, values(index))
+            Next
+            Dim table As New DataTable
+            adapter.Fill(table)
+            Return table
+        End Using
+    End Function
+
+    ' Inserts a copy of row into table, with the values in stamp for the columns it names; the
+    ' identity line number and row-version columns are left to the server.
+    Private Shared Sub InsertCopiedRow(con As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, table As String, row As DataRow, stamp As IDictionary(Of String, Object))
+        Using command As New SqlClient.SqlCommand("", con, tx)
+            Dim columns As New List(Of String)
+            For Each column As DataColumn In row.Table.Columns
+                If String.Equals(column.ColumnName, "IDNumber", StringComparison.OrdinalIgnoreCase) OrElse column.DataType Is GetType(Byte()) Then Continue For
+                Dim name = "@c" & columns.Count.ToString(Globalization.CultureInfo.InvariantCulture)
+                command.Parameters.AddWithValue(name, If(stamp.ContainsKey(column.ColumnName), stamp(column.ColumnName), row(column)))
+                columns.Add("[" & column.ColumnName.Replace("]", "]]") & "]")
+            Next
+            command.CommandText = "INSERT INTO " & table & "(" & String.Join(",", columns) & ") VALUES(" &
+                                  String.Join(",", Enumerable.Range(0, columns.Count).Select(Function(i) "@c" & i.ToString(Globalization.CultureInfo.InvariantCulture))) & ")"
+            command.ExecuteNonQuery()
+        End Using
+    End Sub
+
 End Class

@@ -185,9 +185,8 @@ Partial Public Class FrmFatora
             ERR = Await SyncGiftLinesAsync(useAsyncWriter, TempIDNumber, TempItemId, newKmia2, New List(Of VelratoUserHistoryBatchEntry))
         End If
         ClearItemDetails(FastEditMode)
-        ' When gift lines changed, only the visible lines are refreshed. Otherwise the data is
-        ' reloaded.
-        FillGrid("", TempIDNumber, FastEditMode, If(_giftSyncTouchedRows, FatoraGridRefreshMode.VisualLines, FatoraGridRefreshMode.ReloadData))
+        ' When gift lines changed, the whole grid is reloaded. Otherwise only the edited line is.
+        FillGrid("", TempIDNumber, FastEditMode, If(_giftSyncTouchedRows, FatoraGridRefreshMode.Full, FatoraGridRefreshMode.SingleRow))
         ' Stops if the asynchronous grid refresh reports failure, before the totals are
         ' recalculated.
         If If(useAsyncWriter, Not Await _gridPresentationTask, False) Then Return
