@@ -140,9 +140,13 @@ Partial Public Class FrmFatora
             ' thread, so it must use only the captured values.
             _integratedInventoryRefreshTail = _integratedInventoryRefreshTail.ContinueWith(
             Sub()
-                VelratoInvoiceStockBalanceService.RefreshAggregatesForDocument(
-                    SalaryConnStrOLD, selectedItem, selectedStore, journalContext, formType, 0L, 0L,
-                    includeWaiting, integratedNetHasStock, defaultCurrencyId)
+                If includeWaiting Then
+                    VelratoInvoiceDocumentPostingService.RefreshLegacyWaitingInventory(journalContext.ConnectionString, journalContext.FatoraID, journalContext.DocumentType,
+                        formType, integratedNetHasStock, defaultCurrencyId, "", selectedItem, selectedStore)
+                Else
+                    VelratoInvoiceDocumentPostingService.RefreshLegacyInventory(journalContext.ConnectionString, journalContext.FatoraID, journalContext.DocumentType,
+                        formType, integratedNetHasStock, defaultCurrencyId, "", selectedItem, selectedStore)
+                End If
             End Sub, CancellationToken.None, TaskContinuationOptions.None, TaskScheduler.Default)
         End SyncLock
     End Sub

@@ -365,7 +365,7 @@ Partial Public Class FrmFatora
             ' Posted, not sent, so the background thread does not wait on the UI. Nothing is
             ' posted when no leftover remains or there is no context.
             If scan.Count = 0 OrElse ui Is Nothing Then Return
-            ui.Post(Sub() DeliverApprovalLeftoverSummary(scan), Nothing)
+            ui.Post(Sub() FrmApprovalAlert.ReportLeftoverDrafts(scan), Nothing)
         Catch ex As Exception
             ' Every failure is captured here, so the background task never throws.
             VelratoFailureDiagnostics.Capture(ex, "FrmFatora.ScanApprovalLeftovers", "", Nothing)

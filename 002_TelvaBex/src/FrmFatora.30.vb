@@ -94,8 +94,13 @@ Partial Public Class FrmFatora
         Dim continuingCurrencyId As Long = SysCurrID
         QueueInvoiceJournalWrite(
             Sub()
-                LoadInventoryGridDetails(formType, costProject, selectedItem, selectedStore, True, True,
-                    continuingCurrencyId)
+                If includeWaiting Then
+                    VelratoInvoiceDocumentPostingService.RefreshLegacyWaitingInventory(fatoraContext.ConnectionString, fatoraContext.FatoraID, fatoraContext.DocumentType,
+                        formType, costProject, continuingCurrencyId, "", selectedItem, selectedStore)
+                Else
+                    VelratoInvoiceDocumentPostingService.RefreshLegacyInventory(fatoraContext.ConnectionString, fatoraContext.FatoraID, fatoraContext.DocumentType,
+                        formType, costProject, continuingCurrencyId, "", selectedItem, selectedStore)
+                End If
             End Sub,
             Function() "",
             Sub()

@@ -67,7 +67,7 @@ Partial Public Class FrmFatora
             menuIDs.Add(CLng(OBJ.ToDec(row("ItemID"), Nothing)))
         Next
         Using data As DataTable = ReadSavedKitchenPrintData(context,
-                Function(connection, transaction) KaichinInfo.KdataS1(menuIDs, connection, transaction))
+                Function(connection, transaction) SilaTalabyaPrintPlanner.FetchEffectivePrinterRows(connection, menuIDs, transaction))
             Return SilaTalabyaPrintPlanner.PrinterMapFromRows(data)
         End Using
     End Function

@@ -339,7 +339,7 @@ Partial Public Class FrmFatora
                     End If
                 End If
             End If
-            FillFatoraListGrid()
+            FillGrid()
             If Sheet_Fatora_Resturant = 1 Then
                 If UserDr IsNot Nothing Then
                     Dim restaurantDrawerId As Long = OBJ.ToDec(UserDr("KhazenaID"))

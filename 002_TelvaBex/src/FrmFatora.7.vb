@@ -25,7 +25,7 @@ Partial Public Class FrmFatora
             If permission <> "" AndAlso UserDr IsNot Nothing AndAlso UserDr.Table.Columns.Contains(permission) AndAlso OBJ.ToDec(UserDr(permission)) = 0 Then Continue For
             ' The shown text comes from the bar item, while the handler gets the fixed caption
             ' key. Caption is declared inside the loop, so each lambda keeps its own value.
-            Dim item As New DXMenuItem(sourceItem.Caption, Sub(sender As Object, args As EventArgs) ExecuteManufacturingItemCommand(caption, row))
+            Dim item As New DXMenuItem(sourceItem.Caption, Sub(sender As Object, args As EventArgs) OpenManufacturingItemShortcut(caption, row.Output.ItemID, row.Output.ItemName))
             item.ImageOptions.SvgImage = sourceItem.ImageOptions.SvgImage
             menu.Items.Add(item)
         Next

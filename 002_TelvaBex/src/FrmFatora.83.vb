@@ -29,7 +29,7 @@ Partial Public Class FrmFatora
         ' Ask for an existing revision first, so a retry after an uncertain outcome finds the
         ' saved revision instead of creating a second one.
         Dim result As SilaManufacturingRevisionResult = Await Task.Run(Function() _
-            ConnControl.CreateManufacturingRevision(OBJ.SQLconn, invoice, sheet))
+            SilaInvoiceDocumentPostingService.ReadManufacturingRevision(connection, invoice, sheet))
         If Not ManufacturingRevisionContextCurrent(connection, invoice, sheet, actor) Then Return
         ' Nothing was found, but an earlier create has an unknown outcome. Refuse rather than send
         ' another create.
@@ -51,7 +51,7 @@ Partial Public Class FrmFatora
             If String.IsNullOrWhiteSpace(preview) OrElse Not ManufacturingRevisionContextCurrent(connection, invoice, sheet, actor) Then Return
 
             ' Capture the snapshot on the UI thread before the background call.
-            Dim snapshot As ConnControl.ManufacturingBatchSnapshot = ManufacturingBatchSnapshot
+            Dim snapshot As String = ManufacturingBatchSnapshot
             ' Record the context before the create call. If the outcome turns out unknown, the
             ' check at the top ties it to this invoice, sheet, user and connection.
             _manufacturingRevisionSource = invoice
@@ -59,7 +59,7 @@ Partial Public Class FrmFatora
             _manufacturingRevisionActor = actor
             _manufacturingRevisionConnection = connection
             Try
-                result = Await Task.Run(Function() ConnControl.RevisionManufacturingBatch(OBJ.SQLconn, invoice, snapshot, preview))
+                result = Await Task.Run(Function() SilaInvoiceDocumentPostingService.BeginManufacturingRevision(connection, invoice, sheet, snapshot, preview))
             Catch ex As SilaManufacturingRevisionUnknownException
                 ' This flag keeps later calls off the create path until a lookup settles the
                 ' outcome.

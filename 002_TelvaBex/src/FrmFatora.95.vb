@@ -231,7 +231,7 @@ Partial Public Class FrmFatora
         Try
             Dim headerValues = OBJ.CaptureInvoiceHeaderValues(container, GetInvoiceOriginalHeader())
             MarkInvoiceEntryGap("header-values")
-            Await Task.Run(Sub() entryAuthority.ValidateHeader(headerValues, entryUserNo))
+            Await Task.Run(Sub() entryAuthority.ValidateHeaderWriteFromBatch(activeEntry.CurrentHeader, headerValues, entryUserNo, activeEntry.ValidationTables, activeEntry.Connection, activeEntry.Transaction))
             EnsureInvoiceEntryCompanyCurrent()
             MarkInvoiceEntryGap("header-validation")
             ' The counter is incremented before the commit, so failed attempts are counted too.

@@ -97,7 +97,7 @@ Partial Public Class FrmFatora
     ' May be called from a pool thread, so the warning is posted to the form's thread and not awaited.
     Private Sub ShowTransientWarning(source As String, title As String, text As String)
         If IsDisposed OrElse Not IsHandleCreated Then Return
-        BeginInvoke(New Action(Sub() DevExpress.XtraEditors.XtraMessageBox.Show(Me, text, source & " - " & title, MessageBoxButtons.OK, MessageBoxIcon.Warning)))
+        BeginInvoke(New Action(Sub() DevExpress.XtraEditors.DevExpress.XtraEditors.XtraMessageBox.Show(Me, text, source & " - " & title, MessageBoxButtons.OK, MessageBoxIcon.Warning)))
     End Sub
 
     ' SetSar's write step: one line's price, with the values SetSar read on its own thread.
@@ -261,23 +261,23 @@ Partial Public Class FrmFatora
             Return
         End If
         If OBJ.ToDec(FatoraID.Text, Nothing) <= 0 AndAlso Not Await CreateInvoiceHeaderAsync(useAsyncHeader) Then Return
-        Dim itemId = CLng(OBJ.ToDec(ItemID.Text, Nothing))
-        If itemId = 0 Then Return
+        Dim lineItem = CLng(OBJ.ToDec(ItemID.Text, Nothing))
+        If lineItem = 0 Then Return
 
         Dim quantity As Decimal = OBJ.ToDec(FatoraKmia.Text, Nothing)
         If OBJ.ToDec(UnitID.Text, Nothing) = 0 OrElse quantity <= 0 Then
-            If Not SmartImportRejectLine("الوحدة أو الكمية غير صحيحة.") Then XtraMessageBox.Show(Me, "الـرجـاء إدخـال الوحـدة والكميـة", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            If Not SmartImportRejectLine("الوحدة أو الكمية غير صحيحة.") Then DevExpress.XtraEditors.XtraMessageBox.Show(Me, "الـرجـاء إدخـال الوحـدة والكميـة", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return
         End If
         ' The base quantity is the unit factor times the entered quantity (12 per unit x 3 = 36).
         Dim unitFactor As Decimal = OBJ.ToDec(UnitKmia.Text, Nothing)
         Dim baseQuantity As Decimal = If(unitFactor = 0D, quantity, unitFactor * quantity)
-        If Not Await CheackItemMelsavelAsync(useAsyncHeader, itemId, baseQuantity, itemRow) Then
+        If Not Await CheackItemMelsavelAsync(useAsyncHeader, lineItem, baseQuantity, itemRow) Then
             If SmartImportRejectLine("لا يـوجد رصـيد كـافي لـهذا الصنــف في المخـزن") Then Return
             If Not IsNothing(UserDr) AndAlso OBJ.ToDec(UserDr("UserSkipItemMelsavel")) = 0 Then
-                XtraMessageBox.Show("لا يـوجد رصـيد كـافي لـهذا الصنــف في المخـزن", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                DevExpress.XtraEditors.XtraMessageBox.Show("لا يـوجد رصـيد كـافي لـهذا الصنــف في المخـزن", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Return
-            ElseIf XtraMessageBox.Show("تـحذير نـفـاذ الكميـة, هـل تريد الإستمرار ؟", "رسـالة", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.No Then
+            ElseIf DevExpress.XtraEditors.XtraMessageBox.Show("تـحذير نـفـاذ الكميـة, هـل تريد الإستمرار ؟", "رسـالة", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.No Then
                 Return
             End If
         End If
@@ -293,14 +293,14 @@ Partial Public Class FrmFatora
         Dim fields = SilaDataAccess.WithGeneratedExpiryField(
             SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                 {"FatoraID", OBJ.ToDec(FatoraID.Text)}, {"DocumentType", DocumentType_Sheet}, {"TreeCostID", OBJ.ToDec(TreeCostID.Text)},
-                {"ItemID", itemId}, {"ItemName", itemNameText}, {"UnitID", OBJ.ToDec(UnitID.Text)}, {"UnitKmia", unitFactor},
+                {"ItemID", lineItem}, {"ItemName", itemNameText}, {"UnitID", OBJ.ToDec(UnitID.Text)}, {"UnitKmia", unitFactor},
                 {"FatoraKmia", quantity}, {"Kmia", baseQuantity}, {"KmiaShra", If(takesIn, baseQuantity, 0D)}, {"KmiaPay", If(paysOut, baseQuantity, 0D)},
                 {"CurrSar", price}, {"Sar", price * rate}, {"Sum", OBJ.ToDec(Sum.Text)}, {"ItemCost", OBJ.ToDec(ItemCost.Text)},
                 {"RecNote", Format(Now, "yyMMddHHmmss")}, {"CurrID", OBJ.ToDec(CurrID.Text)}, {"CurrSarf", rate},
                 {"StoreID", OBJ.ToDec(StoreID.Text)}, {"IsEntajRow", 0}, {"HideRow", 0}
             }, SilaDimensionTags.QaidFragment(ProjectID.Text, BranchID.Text, ProjectItemID.Text)),
             expiry)
-        Dim historyText = "إضافة صنف: [ " & itemId & " - " & itemNameText & " ]  في [ " & LblTitel.Text & " ] رقم: [ " & OBJ.ToDec(FatoraID.Text) & " ]  الكمية: [ " & quantity & " ]  عند الساعة: " & Now & " "
+        Dim historyText = "إضافة صنف: [ " & lineItem & " - " & itemNameText & " ]  في [ " & LblTitel.Text & " ] رقم: [ " & OBJ.ToDec(FatoraID.Text) & " ]  الكمية: [ " & quantity & " ]  عند الساعة: " & Now & " "
 
         If TwoTripItemEntryEligible(useAsyncHeader) Then
             ' Nothing: the entry was not held and the plain insert below runs; "": held; else the error.
@@ -323,7 +323,7 @@ Partial Public Class FrmFatora
                 Finally
                     FinishTwoTripItemEntryNow()
                 End Try
-                If OBJ.ToDec(ProgDr.Item("AutoFatoraTempShra"), Nothing) = 1 Then SetItemMelsavel(itemId, 0L, True)
+                If OBJ.ToDec(ProgDr.Item("AutoFatoraTempShra"), Nothing) = 1 Then SetItemMelsavel(lineItem, 0L, True)
                 Return
             End If
         End If
@@ -337,15 +337,15 @@ Partial Public Class FrmFatora
         SetUserHistory(DocumentType_Sheet, OBJ.ToDec(FatoraID.Text), "إضافة صنف", historyText)
         If OBJ.ToDec(ProgDr("AllowGift"), Nothing) = 1 AndAlso (FormType_Number = 1 Or FormType_Number = 5) AndAlso Await GiftLinkColumnReadyAsync(useAsyncHeader) Then
             Dim lineId = CLng(OBJ.ToDec(Await GetItemEntryValueAsync(useAsyncHeader,
-                "SELECT MAX(IDNumber) AS IDNumber FROM TblFatoraHaraka WHERE FatoraID=" & CLng(OBJ.ToDec(FatoraID.Text, Nothing)) & " AND DocumentType=" & CLng(OBJ.ToDec(DocumentType_Sheet, Nothing)) & " AND ItemID=" & itemId, "IDNumber"), Nothing))
-            ERR = Await SyncGiftLinesAsync(useAsyncHeader, lineId, itemId, quantity, New List(Of VelratoUserHistoryBatchEntry))
+                "SELECT MAX(IDNumber) AS IDNumber FROM TblFatoraHaraka WHERE FatoraID=" & CLng(OBJ.ToDec(FatoraID.Text, Nothing)) & " AND DocumentType=" & CLng(OBJ.ToDec(DocumentType_Sheet, Nothing)) & " AND ItemID=" & lineItem, "IDNumber"), Nothing))
+            ERR = Await SyncGiftLinesAsync(useAsyncHeader, lineId, lineItem, quantity, New List(Of VelratoUserHistoryBatchEntry))
         End If
         ClearItemDetails(False)
         FillGrid("", -1, False, FatoraGridRefreshMode.AppendNewRows)
         If useAsyncHeader AndAlso Not Await _gridPresentationTask Then Return
         Await EditTblFatoraCoreAsync(useAsyncHeader, 1, True)
-        Await ApplyItemNisbaToFatoraAsync(useAsyncHeader, itemId, itemNameText)
-        If OBJ.ToDec(ProgDr.Item("AutoFatoraTempShra"), Nothing) = 1 Then SetItemMelsavel(itemId, 0L, True)
+        Await ApplyItemNisbaToFatoraAsync(useAsyncHeader, lineItem, itemNameText)
+        If OBJ.ToDec(ProgDr.Item("AutoFatoraTempShra"), Nothing) = 1 Then SetItemMelsavel(lineItem, 0L, True)
         ' Unless the caller goes on with its own entry, the entry box is ready for the next item.
         If Not skipSearchItem AndAlso ItemBarcode.CanFocus Then ItemBarcode.Select()
     End Function
@@ -443,7 +443,7 @@ Partial Public Class FrmFatora
         End Try
         Dim notice = FinishInvoiceCopy(sourceLines, sourceItems, newInvoice, targetSheet, targetFormType)
         SetUserHistory(targetSheet, newInvoice, mode, mode & ": [ " & LblTitel.Text & " ] رقم: [ " & sourceInvoice & " ] إلى رقم: [ " & newInvoice & " ]  عند الساعة: " & Now & " ")
-        If notice <> "" Then XtraMessageBox.Show(Me, notice, "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        If notice <> "" Then DevExpress.XtraEditors.XtraMessageBox.Show(Me, notice, "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Dim copy As New FrmFatora With {.DocumentType_Sheet = targetSheet, .SelectedFatoraID = newInvoice, .MinimizeBox = False}
         copy.Show()
     End Sub
@@ -464,7 +464,7 @@ Partial Public Class FrmFatora
             End Using
         End Using
         If books.Rows.Count = 0 Then
-            XtraMessageBox.Show("لا يـوجد دفـاتر لإختيـارها, يجـب إنشاء دفاتـر أولا", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            DevExpress.XtraEditors.XtraMessageBox.Show("لا يـوجد دفـاتر لإختيـارها, يجـب إنشاء دفاتـر أولا", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return 0
         End If
         If books.Rows.Count = 1 Then Return CLng(OBJ.ToDec(books.Rows(0)("SheetID"), Nothing))
@@ -506,5 +506,80 @@ Partial Public Class FrmFatora
             command.ExecuteNonQuery()
         End Using
     End Sub
+
+    ' A header-save line fix may ride with the header only when it is scoped to this document's
+    ' lines: its WHERE names both FatoraID and DocumentType, as the dimension fix and the pending
+    ' store move do.
+    Private Shared Function KeyHasLineIdentityFields(statement As String) As Boolean
+        If String.IsNullOrWhiteSpace(statement) Then Return False
+        Dim at = statement.IndexOf(" WHERE ", StringComparison.OrdinalIgnoreCase)
+        If at < 0 Then Return False
+        Dim filter = statement.Substring(at)
+        Return filter.IndexOf("FatoraID=", StringComparison.OrdinalIgnoreCase) >= 0 AndAlso filter.IndexOf("DocumentType=", StringComparison.OrdinalIgnoreCase) >= 0
+    End Function
+
+    ' Reads the stored header row of one invoice, the row header saves are compared against.
+    Friend NotInheritable Class TableEntryReloader
+        Friend Shared Function Load(connectionString As String, invoice As Long, sheet As Long) As DataTable
+            Using con As New SqlClient.SqlConnection(connectionString),
+                  command As New SqlClient.SqlCommand("SELECT * FROM dbo.TblFatora WHERE FatoraID=@invoice AND DocumentType=@sheet", con),
+                  adapter As New SqlClient.SqlDataAdapter(command)
+                command.Parameters.Add("@invoice", SqlDbType.BigInt).Value = invoice
+                command.Parameters.Add("@sheet", SqlDbType.BigInt).Value = sheet
+                Dim table As New DataTable
+                adapter.Fill(table)
+                Return table
+            End Using
+        End Function
+    End Class
+
+    ' The expense save button's tracked work: the lines captured at click time are saved in one
+    ' transaction off the UI thread against the snapshot read then; the screen reads the stored
+    ' lines again only while it still shows the same expense read.
+    Private Async Function ProcessInvoiceExpenseEntryAsync(invoice As Long, sheet As Long, connection As String,
+                                                           lines As IEnumerable(Of VelratoInvoiceExpenseLine),
+                                                           expected As IEnumerable(Of VelratoInvoiceExpenseLine),
+                                                           mode As SilaInvoiceExpenseAllocationMode,
+                                                           inputs As IDictionary(Of Long, VelratoInvoiceExpenseAllocationInput),
+                                                           formType As Integer, version As Integer, snapshot As String) As Task
+        Dim committedSnapshot = Await Task.Run(Function() SaveExpenseDraftTransaction(connection, invoice, sheet, formType, snapshot, lines, mode, expected, inputs))
+        If Not IsCurrentInvoiceExpenseRead(version, invoice, sheet, connection, formType) Then Return
+        UpdateInvoiceDocumentSnapshot(committedSnapshot, connection, invoice, sheet)
+        NotifyInvoiceExpenseSaved()
+    End Function
+
+    ' What one expense read is for: the invoice, its book and the company.
+    Private NotInheritable Class ExpenseReadRequest
+        Public ReadOnly Invoice As Long
+        Public ReadOnly DocumentType As Long
+        Public ReadOnly Connection As String
+        Public Sub New(invoice As Long, sheet As Long, connection As String)
+            Me.Invoice = invoice
+            DocumentType = sheet
+            Me.Connection = connection
+        End Sub
+    End Class
+
+    ' One expense read, filled off the UI thread: the stored lines, the posted legacy sources'
+    ' base total and the count of all sources, the journal lock and the allocation mode.
+    Private NotInheritable Class ExpenseReadSnapshot
+        Public ReadOnly Request As ExpenseReadRequest
+        Public Lines As List(Of VelratoInvoiceExpenseLine)
+        Public LegacyTotal As Decimal
+        Public LegacySourceCount As Integer
+        Public QaidLocked As Boolean
+        Public ManualRows As SilaInvoiceExpenseAllocationMode
+        Public Sub New(request As ExpenseReadRequest)
+            Me.Request = request
+        End Sub
+        Public Sub ReadLegacyExpenses()
+            Lines = VelratoInvoiceExpenseService.LoadLines(Request.Connection, Request.Invoice, Request.DocumentType)
+            Dim legacy = VelratoInvoiceExpenseService.LoadLegacySources(Request.Connection, Request.Invoice, Request.DocumentType)
+            LegacyTotal = legacy.Rows.Cast(Of DataRow)().Where(Function(row) CBool(row("IsPosted"))).Sum(Function(row) Convert.ToDecimal(row("BaseAmount")))
+            LegacySourceCount = legacy.Rows.Count
+            QaidLocked = ReadInvoiceExpenseQaidLock(Request.Connection, Request.Invoice, Request.DocumentType)
+            ManualRows = VelratoInvoiceExpenseService.LoadAllocationMode(Request.Connection, Request.Invoice, Request.DocumentType)
+        End Sub
+    End Class
 
 End Class
