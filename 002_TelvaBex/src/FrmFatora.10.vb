@@ -141,10 +141,10 @@ Partial Public Class FrmFatora
             _integratedInventoryRefreshTail = _integratedInventoryRefreshTail.ContinueWith(
             Sub()
                 If includeWaiting Then
-                    VelratoInvoiceDocumentPostingService.RefreshLegacyWaitingInventory(journalContext.ConnectionString, journalContext.FatoraID, journalContext.DocumentType,
+                    SilaInvoiceDocumentPostingService.RefreshLegacyWaitingInventory(journalContext.ConnectionString, journalContext.FatoraID, journalContext.DocumentType,
                         formType, integratedNetHasStock, defaultCurrencyId, "", selectedItem, selectedStore)
                 Else
-                    VelratoInvoiceDocumentPostingService.RefreshLegacyInventory(journalContext.ConnectionString, journalContext.FatoraID, journalContext.DocumentType,
+                    SilaInvoiceDocumentPostingService.RefreshLegacyInventory(journalContext.ConnectionString, journalContext.FatoraID, journalContext.DocumentType,
                         formType, integratedNetHasStock, defaultCurrencyId, "", selectedItem, selectedStore)
                 End If
             End Sub, CancellationToken.None, TaskContinuationOptions.None, TaskScheduler.Default)

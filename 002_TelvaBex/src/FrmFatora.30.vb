@@ -95,10 +95,10 @@ Partial Public Class FrmFatora
         QueueInvoiceJournalWrite(
             Sub()
                 If includeWaiting Then
-                    VelratoInvoiceDocumentPostingService.RefreshLegacyWaitingInventory(fatoraContext.ConnectionString, fatoraContext.FatoraID, fatoraContext.DocumentType,
+                    SilaInvoiceDocumentPostingService.RefreshLegacyWaitingInventory(fatoraContext.ConnectionString, fatoraContext.FatoraID, fatoraContext.DocumentType,
                         formType, costProject, continuingCurrencyId, "", selectedItem, selectedStore)
                 Else
-                    VelratoInvoiceDocumentPostingService.RefreshLegacyInventory(fatoraContext.ConnectionString, fatoraContext.FatoraID, fatoraContext.DocumentType,
+                    SilaInvoiceDocumentPostingService.RefreshLegacyInventory(fatoraContext.ConnectionString, fatoraContext.FatoraID, fatoraContext.DocumentType,
                         formType, costProject, continuingCurrencyId, "", selectedItem, selectedStore)
                 End If
             End Sub,

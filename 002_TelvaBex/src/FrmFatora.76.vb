@@ -213,7 +213,7 @@ Partial Public Class FrmFatora
             ' The company guard runs before and after each background call, so the work is stopped
             ' if the company context changes during the call.
             companyGuard()
-            Dim group = Await Task.Run(Function() service.LoadGroupForRow(invoiceID, lineID))
+            Dim group = Await Task.Run(Function() service.LoadGroupForLine(invoiceID, documentType, lineID))
             companyGuard()
             If openVersion <> _shortcutDocumentVersion OrElse IsDisposed Then Exit Function
             ' Only the material line of a group with positive length and width can be edited from
@@ -290,7 +290,7 @@ Partial Public Class FrmFatora
             group.WidthCm = widthCm
             group.PieceCount = pieceCount
 
-            Await Task.Run(Function() service.SaveGroup(Me.FatoraID.Text, group))
+            Await Task.Run(Function() service.SaveGroup(group))
             companyGuard()
             If openVersion <> _shortcutDocumentVersion OrElse IsDisposed Then Exit Function
             ' The grid is reloaded before the invoice totals are recomputed, so the totals use the

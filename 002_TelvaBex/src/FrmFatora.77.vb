@@ -94,17 +94,17 @@ Partial Public Class FrmFatora
             Dim document As VelratoManufacturingBatchDocument
             Dim outputNames As Tuple(Of Dictionary(Of Long, String), Dictionary(Of Long, String))
             If invoice > 0 Then
-                document = Await Task.Run(Function() SilaManufacturingProductHub.ReadBatch(connection, invoice, sheet))
+                document = Await Task.Run(Function() SilaManufacturingBatchService.Load(connection, invoice, sheet))
                 ' When the output names are already known, empty maps skip the extra name query.
                 If ManufacturingOutputNamesKnown(document.Outputs) Then
                     outputNames = Tuple.Create(New Dictionary(Of Long, String)(), New Dictionary(Of Long, String)())
                 Else
-                    outputNames = Await Task.Run(Function() RawMaterialsOutputDates.ReadDocumentOutputNames(connection, invoice, sheet))
+                    outputNames = Await Task.Run(Function() ReadManufacturingOutputNames(connection, document.Outputs))
                 End If
             Else
                 ' An unsaved document has no batch to read, so only joint-cost availability is
                 ' fetched.
-                Dim jointCostAvailable = Await Task.Run(Function() RawMaterialsOutputDates.JointCostExists(connection))
+                Dim jointCostAvailable = Await Task.Run(Function() SilaManufacturingBatchService.JointCostSchemaAvailable(connection))
                 document = New VelratoManufacturingBatchDocument() With {.FatoraID = 0L, .DocumentType = sheet, .DocumentWait = 1, .JointCostAvailable = jointCostAvailable}
                 outputNames = Tuple.Create(New Dictionary(Of Long, String)(), New Dictionary(Of Long, String)())
             End If

@@ -122,21 +122,12 @@ Partial Public Class FrmFatora
         Dim currentContextIDSync As Integer = _manufacturingBatchReadVersion
         Dim assignedOutputLineIDSync As Long = ManufacturingBatchAssignedOutputLineID
         Dim snapshotSync As String = ManufacturingBatchSnapshot
-        ' The current culture is cloned here so that the background thread formats inserted values
-        ' with the user's culture rather than its own.
-        Dim currentCultureSync As CultureInfo = CType(CultureInfo.CurrentCulture.Clone(), CultureInfo)
-        ' The lambda builds its statements from this array, never from the caller's sequence.
+        ' The lambda inserts the values from this array, never from the caller's sequence.
         Dim fieldsSnapshot As KeyValuePair(Of String, Object)() = PrivaFen.MainLibalary.EvnolorLibalary.SnapshotFieldValues(fieldsToInsert).ToArray()
         Try
-            Dim createDocument As Func(Of VelratoManufacturingBatchDocument) = Function() SilaManufacturingBatchService.ExecuteRawDraftWithIndependentDraftHash(
+            Dim createDocument As Func(Of VelratoManufacturingBatchDocument) = Function() SilaManufacturingBatchService.InsertRawDraft(
                     connectionStringSync, documentIDSync, documentTypeSync,
-                    fieldsSnapshot.Select(Function(field)
-                                              Return SilaManufacturingBatchService.BuildRawInsertStatement(connectionStringSync,
-                                                                                                           documentIDSync,
-                                                                                                           field.Key,
-                                                                                                           field.Value,
-                                                                                                           currentCultureSync)
-                                          End Function).ToArray(), assignedOutputLineIDSync, snapshotSync)
+                    fieldsSnapshot.ToDictionary(Function(field) field.Key, Function(field) field.Value), assignedOutputLineIDSync, snapshotSync)
             Dim documentOwner As VelratoManufacturingBatchDocument =
                     If(useAsyncIO, Await Task.Run(createDocument), createDocument())
             If ManufacturingBatchContextCurrent(currentContextIDSync, connectionStringSync, documentIDSync,
@@ -176,7 +167,7 @@ Partial Public Class FrmFatora
         itemsTable.ImportRow(sourceRow)
         Await RunTrackedUserItemEntryAsync(
             Async Function()
-                Await ShowMarbleDimensionsForItemsTableAsync(itemsTable)
+                Await EditMarbleAsync(itemsTable.Rows(0))
             End Function)
     End Sub
 

@@ -37,10 +37,10 @@ Partial Public Class FrmFatora
             If _manufacturingEffectPendingKnown Then
                 Dim knownResult As VelratoInvoicePostingResult = _manufacturingEffectPendingResult
                 If knownResult Is Nothing Then Throw New InvalidOperationException("لم تُثبت هوية النتيجة المعروفة؛ لم يُرسل حفظ آخر.")
-                Dim verifiedResult As VelratoInvoicePostingResult = Await Task.Run(Function() VelratoInvoicePostingService.ConfirmManufacturingEffectiveResult(Conn, SourceSheet, SourceRevision, knownResult))
+                Dim verifiedResult As VelratoInvoicePostingResult = Await Task.Run(Function() SilaInvoiceDocumentPostingService.ReadManufacturingCorrectionPublication(Conn, SourceRevision, SourceSheet, knownResult))
                 If verifiedResult Is Nothing Then Throw New InvalidOperationException("تعذر التحقق من النتيجة المحفوظة؛ لم يُرسل حفظ آخر.")
             Else
-                Dim postResult As VelratoInvoicePostingResult = Await Task.Run(Function() VelratoInvoicePostingService.PostInvoiceDocument(Conn, SourceRevision, SourceSheet, Me.Win32Handle))
+                Dim postResult As VelratoInvoicePostingResult = Await Task.Run(Function() SilaInvoiceDocumentPostingService.ReadManufacturingCorrectionResult(Conn, SourceRevision, SourceSheet, _manufacturingEffectPendingBook, _manufacturingEffectPendingRevision, _manufacturingEffectPendingApproved))
                 If postResult Is Nothing Then Throw New InvalidOperationException("لم تُثبت نتيجة الطلب بعد؛ لم يُرسل تصحيح آخر. راجع النتيجة المحفوظة قبل أي إجراء مالي جديد.")
                 ' Marked known before the refresh, so if the refresh below fails the next click
                 ' takes the confirm path instead of posting again.
@@ -68,7 +68,7 @@ Partial Public Class FrmFatora
             Throw New InvalidOperationException("توجد تعديلات غير محفوظة على المصدر التاريخي. افتح مراجعة جديدة بدلاً من استبدال الأصل.")
         End If
         If Not ManufacturingRevisionContextCurrent(Conn, SourceRevision, SourceSheet, ExpectedActor) Then Exit Function
-        Dim preview As VelratoInventoryValuationPreview = Await Task.Run(Function() VelratoInventoryValuationService.PreviewManufacturingValuationBoundary(Conn, SourceRevision, SourceSheet))
+        Dim preview As VelratoInventoryValuationPreview = Await Task.Run(Function() SilaInvoiceDocumentPostingService.PreviewManufacturingCorrection(Conn, SourceRevision, SourceSheet, approved))
         If Not ManufacturingRevisionContextCurrent(Conn, SourceRevision, SourceSheet, ExpectedActor) Then Exit Function
         If Not preview.EffectivePlanOnly Then
             XtraMessageBox.Show(Me, "هذه المذكرة لا تحتاج تصحيحاً بتاريخ نفاذ مستقل؛ استخدم زر الاعتماد الأصلي للمذكرة.", "التصنيع", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -78,7 +78,7 @@ Partial Public Class FrmFatora
         Dim decisionId As String = ConfirmManufacturingValuationPreview(approved, True)
         If String.IsNullOrWhiteSpace(decisionId) Then Exit Function
 
-        Dim books As DataTable = Await Task.Run(Function() VelratoInventoryValuationService.GetAuthorizedInventoryLedgerBooks(Conn))
+        Dim books As DataTable = Await Task.Run(Function() SilaInvoiceDocumentPostingService.ManufacturingCorrectionBooks(Conn, SourceRevision, SourceSheet, approved))
         If Not ManufacturingRevisionContextCurrent(Conn, SourceRevision, SourceSheet, ExpectedActor) Then Exit Function
         If books.Rows.Count = 0 Then Throw New UnauthorizedAccessException("لا يوجد دفتر حركة مخزون وقيد متاح لهذا التصحيح ضمن صلاحياتك ومخازن المصدر.")
         Dim bookNo As Long
@@ -99,7 +99,7 @@ Partial Public Class FrmFatora
         End If
         If Not ManufacturingRevisionContextCurrent(Conn, SourceRevision, SourceSheet, ExpectedActor) Then Exit Function
 
-        Dim sourceSnapshot As VelratoInvoiceReadService.InvoiceDocumentSnapshot = ManufacturingBatchSnapshot
+        Dim sourceSnapshot As String = ManufacturingBatchSnapshot
         _manufacturingEffectPendingSource = SourceRevision
         _manufacturingEffectPendingSheet = SourceSheet
         _manufacturingEffectPendingBook = bookNo
@@ -112,7 +112,7 @@ Partial Public Class FrmFatora
             ' The field is copied to a local so the background lambda uses the value read on the
             ' UI thread.
             Dim reviewRecipient = _manufacturingReviewRecipient
-            result = Await Task.Run(Function() VelratoInvoicePostingService.PostManufacturingEffectiveCorrection(Conn, SourceSheet, SourceRevision, decisionId, sourceSnapshot, reviewRecipient))
+            result = Await Task.Run(Function() SilaInvoiceDocumentPostingService.SaveManufacturingCorrection(Conn, SourceRevision, SourceSheet, bookNo, approved, sourceSnapshot, decisionId, reviewRecipient))
         Catch ex As VelratoManufacturingEffectiveCommitUnknownException
             ' Recording the revision before rethrowing routes the next click into the pending
             ' branch, whether the commit outcome is unknown or already known.

@@ -46,7 +46,7 @@ Partial Public Class FrmFatora
         ' Dimensions are fetched from the barcode service only when the line gave none at all,
         ' and the call runs off the UI thread.
         If dr.LengthCm = 0D AndAlso dr.WidthCm = 0D AndAlso dr.ThicknessCm = 0D AndAlso dr.SourceBarcodeID > 0 Then
-            Dim barcodeMeasure As Decimal() = Await Task.Run(Function() service.GetBarcodeDimensionsCm(dr.SourceBarcodeID))
+            Dim barcodeMeasure As Decimal() = Await Task.Run(Function() service.LoadSlabDimensions(dr.SourceBarcodeID))
             guard()
             ' The await can outlast the invoice that started it, so a result for an older
             ' document version, or for a closed form, is dropped as Nothing.

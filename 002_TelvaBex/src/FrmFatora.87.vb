@@ -36,16 +36,16 @@ Partial Public Class FrmFatora
             Dim isDirectService As Object = IsMarbleServiceChildRow(line) OrElse (directServiceMode AndAlso invoiceCatalog.Services.Any(Function(item) item.ServiceItemID = directServiceID))
             ' Cut options load in parallel only for a non-service line with an item ID. The task
             ' is awaited after the drafts load.
-            Dim parentWageTask As Task(Of List(Of VelratoMarbleCutWageOption)) = If(Not isDirectService AndAlso directServiceID > 0, Task.Run(Function() invoiceFactoryService.LoadCutOptions(directServiceID)), Nothing)
+            Dim parentWageTask As Task(Of List(Of VelratoMarbleCutWageOption)) = If(Not isDirectService AndAlso directServiceID > 0, Task.Run(Function() invoiceFactoryService.LoadCutWageOptions(directServiceID)), Nothing)
             Dim directResult As VelratoMarbleGroupDraft = Nothing
             Dim lineCopies As Dictionary(Of Long, VelratoMarbleGroupDraft) = Nothing
             Dim selectedGridLines As List(Of DataRow) = Nothing
             If isDirectService Then
-                directResult = Await Task.Run(Function() invoiceFactoryService.LoadDraftByInvoiceLine(directServiceLineID))
+                directResult = Await Task.Run(Function() invoiceFactoryService.LoadGroupForLine(documentRowID, documentTypeSheet, directServiceLineID))
             Else
                 selectedGridLines = MarbleEditorGridRows(line, directServiceID, invoiceCatalog)
                 Dim invoiceLineIDs As List(Of Long) = selectedGridLines.Select(Function(row) CLng(TelvaBexModule.OBJ.ToDec(row("IDNumber"), Nothing))).ToList()
-                lineCopies = Await Task.Run(Function() invoiceFactoryService.LoadDraftsByInvoiceLines(documentTypeSheet, documentRowID, invoiceLineIDs))
+                lineCopies = Await Task.Run(Function() invoiceFactoryService.LoadGroupsForLines(documentRowID, documentTypeSheet, invoiceLineIDs))
             End If
             Dim parentCutWageOptions As List(Of VelratoMarbleCutWageOption) = Nothing
             If parentWageTask IsNot Nothing Then
@@ -137,7 +137,7 @@ Partial Public Class FrmFatora
                                 savedOperationSketches(savedOperation.OperationID) = savedOperation.SketchMarkup
                             Next
                         Next
-                        Await Task.Run(Sub() invoiceFactoryService.UpdateSketch(savedSketches, savedOperationSketches))
+                        Await Task.Run(Sub() invoiceFactoryService.SaveSketchNotes(documentRowID, documentTypeSheet, savedOperationSketches, savedSketches))
                         runOnInvoiceGuard()
                         Return
                     End If
@@ -153,10 +153,10 @@ Partial Public Class FrmFatora
                 End If
                 If lineCopies Is Nothing Then
                     Dim editedDraft As VelratoMarbleGroupDraft = editor.ResultDraft
-                    Await Task.Run(Function() invoiceFactoryService.Save(editedDraft))
+                    Await Task.Run(Function() invoiceFactoryService.SaveGroup(editedDraft))
                 Else
                     Dim editedDrafts As List(Of VelratoMarbleGroupDraft) = editor.ResultDrafts
-                    Await Task.Run(Function() invoiceFactoryService.SaveMany(editedDrafts))
+                    Await Task.Run(Function() invoiceFactoryService.SaveGroups(editedDrafts))
                 End If
                 runOnInvoiceGuard()
                 ' The drafts are already saved at this point. A stale document version or a closed

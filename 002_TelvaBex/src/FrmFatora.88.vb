@@ -71,7 +71,7 @@ Private Async Function DeleteMarbleLineAsync(invoice As Long, sheet As Long, lin
         companyGuard = Me.MarbleCompanyGuard(connectionString, userNumber, VelratoWorkspaceAuthorizationService.CurrentScopeIdentity())
     Try
         Dim service As New SilaMarbleFactoryService(connectionString, userNumber, companyGuard)
-        Dim hasLines As Boolean = Await Task.Run(Function() service.DeleteLine(invoice, sheet, lineID))
+        Dim hasLines As Boolean = Await Task.Run(Function() service.RemoveInvoiceLine(invoice, sheet, lineID))
         companyGuard()
         ' The delete runs off the UI thread, so the form may now show another invoice or be
         ' disposed. The header is left alone then, yet success is still returned.

@@ -70,7 +70,7 @@ Partial Public Class FrmFatora
         Dim userNumber As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         Dim service As New SilaMarbleFactoryService(connectionString, userNumber, MarbleCompanyGuard(connectionString, userNumber, VelratoWorkspaceAuthorizationService.CurrentScopeIdentity()))
         Try
-            Await Task.Run(Sub() service.ClearMarbleLines(invoice, sheet))
+            Await Task.Run(Sub() service.ClearInvoiceLines(invoice, sheet))
             ' The header flag is reset only when the cleared invoice and sheet are the ones on
             ' screen.
             If invoice = CLng(TelvaBexModule.OBJ.ToDec(FatoraID.Text, Nothing)) AndAlso sheet = CLng(DocumentType_Sheet) Then

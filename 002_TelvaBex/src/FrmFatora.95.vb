@@ -81,11 +81,11 @@ Partial Public Class FrmFatora
             ' Cost data needs finance access as well as the inventory cost permission.
             Dim canSeePrintCost As Boolean = canPrintFinance AndAlso SilaInventoryReportQueryPolicy.CanViewCosts()
             Using snapshot As VelratoMarbleInvoicePrintSnapshot = Await Task.Run(Function()
-                                                                                  Return factoryService.CaptureInvoicePrintSnapshot(
+                                                                                  Return factoryService.ReadInvoicePrintSnapshot(
                                                                                       printInvoiceID,
                                                                                       printDocumentType,
                                                                                       canPrintFinance,
-                                                                                      canSeePrintCost)
+                                                                                      includeCosts:=canSeePrintCost)
                                                                               End Function)
 
                 completeMarblePrintContext()

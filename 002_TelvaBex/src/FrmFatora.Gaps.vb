@@ -97,7 +97,7 @@ Partial Public Class FrmFatora
     ' May be called from a pool thread, so the warning is posted to the form's thread and not awaited.
     Private Sub ShowTransientWarning(source As String, title As String, text As String)
         If IsDisposed OrElse Not IsHandleCreated Then Return
-        BeginInvoke(New Action(Sub() DevExpress.XtraEditors.DevExpress.XtraEditors.XtraMessageBox.Show(Me, text, source & " - " & title, MessageBoxButtons.OK, MessageBoxIcon.Warning)))
+        BeginInvoke(New Action(Sub() DevExpress.XtraEditors.XtraMessageBox.Show(Me, text, source & " - " & title, MessageBoxButtons.OK, MessageBoxIcon.Warning)))
     End Sub
 
     ' SetSar's write step: one line's price, with the values SetSar read on its own thread.
@@ -581,5 +581,35 @@ Partial Public Class FrmFatora
             ManualRows = VelratoInvoiceExpenseService.LoadAllocationMode(Request.Connection, Request.Invoice, Request.DocumentType)
         End Sub
     End Class
+
+    ' The production item picker's scope guard: a pick still applies while the screen shows the
+    ' company and book the picker was opened for.
+    Private Function CanClearProductionItemPickerForNavigation(openedConnection As String, sheet As Long, invoice As Long, rowCount As Integer, openedSheet As Long) As Boolean
+        Return String.Equals(openedConnection, If(OBJ.SQLconn Is Nothing, "", OBJ.SQLconn.ConnectionString), StringComparison.Ordinal) AndAlso sheet = CLng(OBJ.ToDec(openedSheet, Nothing))
+    End Function
+
+    ' Approval's background step: the cash/card split (with the card account) is kept for the
+    ' invoice, so the payment form offers it again. A failure is only recorded.
+    Private Shared Sub SavePaymentPreferenceAndPayCard(invoice As Long, sheet As Long, connectionString As String, userId As Long, preference As VelratoInvoicePaymentPreference)
+        Try
+            VelratoInvoicePaymentPreference.Save(connectionString, invoice, sheet, preference, userId)
+        Catch ex As Exception
+            VelratoFailureDiagnostics.Capture(ex, "FrmFatora.SavePaymentPreferenceAndPayCard", "", Nothing)
+        End Try
+    End Sub
+
+    ' The currency the saved invoice holds (CurrID, CurrSarf and the currency's name), read back
+    ' after a failed marble currency change.
+    Private Shared Function LoadSavedMarbleCurrency(connectionString As String, invoice As Long, sheet As Long) As DataTable
+        Using con As New SqlClient.SqlConnection(connectionString),
+              command As New SqlClient.SqlCommand("SELECT a.CurrID, a.CurrSarf, ISNULL(c.CurrName, N'') AS CurrName FROM dbo.TblFatora a LEFT JOIN dbo.TblCurrency c ON c.CurrID=a.CurrID WHERE a.FatoraID=@invoice AND a.DocumentType=@sheet", con),
+              adapter As New SqlClient.SqlDataAdapter(command)
+            command.Parameters.Add("@invoice", SqlDbType.BigInt).Value = invoice
+            command.Parameters.Add("@sheet", SqlDbType.BigInt).Value = sheet
+            Dim table As New DataTable
+            adapter.Fill(table)
+            Return table
+        End Using
+    End Function
 
 End Class
