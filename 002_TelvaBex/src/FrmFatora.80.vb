@@ -44,7 +44,7 @@ Partial Public Class FrmFatora
         picked.UseRelativeValueAllocation = _manufacturingProductsUi.RelativeValue
         If Not picked.UseRelativeValueAllocation Then picked.EstimatedUnitPrice = Nothing
         If picked.UseRelativeValueAllocation AndAlso Not picked.EstimatedUnitPrice.HasValue Then
-            picked.EstimatedUnitPrice = Await Task.Run(Function() GetItemPurchasePriceForManufacturingMerge(connection, picked.ItemID, picked.UnitID))
+            picked.EstimatedUnitPrice = Await Task.Run(Function() SilaManufacturingBatchService.ReadEstimatedUnitPrice(connection, picked.ItemID, picked.UnitID))
             If Not ManufacturingBatchContextCurrent(version, connection, invoice, sheet) Then Return Nothing
         End If
         ' With no store from the sheet or invoice, the user must pick one. Cancelling drops the

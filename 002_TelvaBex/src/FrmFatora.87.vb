@@ -146,7 +146,7 @@ Partial Public Class FrmFatora
                 ' invoice is then reopened and its entries saved, and the posting must finish
                 ' before the drafts are written.
                 If TelvaBexModule.OBJ.ToDec(DocumentWait.Text, Nothing) = 0D Then
-                    _legacyPreviousApprovedSnapshot = Await Task.Run(Function() LegacyApprovedSnapshotHash())
+                    _legacyPreviousApprovedSnapshot = Await Task.Run(Function() LegacyApprovedSnapshotHash(documentRowID, documentTypeSheet, connectionString))
                     Await EditTblFatoraCoreAsync(True, 1, True)
                     SaveTblQaid()
                     If Not Await WaitPendingInvoicePostingAsync("تعذر إعادة فتح الفاتورة للتعديل") Then Return

@@ -58,9 +58,9 @@ Private Async Function PrepareMarbleDraftAsync() As Task(Of Boolean)
         companyGuard = Me.MarbleCompanyGuard(connectionString, userNumber, VelratoWorkspaceAuthorizationService.CurrentScopeIdentity())
     If Not Await Me.WaitPendingInvoicePostingAsync("تعديل مصنعيات الرخام") Then Return False
     companyGuard()
-    ' The snapshot is read before reopening, so it holds the approved header as it was.
+    ' The snapshot is read before reopening, so it holds the approved journal as it was.
     Me._legacyPreviousApprovedSnapshot = Await Task.Run(
-        Function() VelratoDocumentSnapshotReader.ReadHeaderSnapshotTextLegacy(invoiceId, sheetId))
+        Function() LegacyApprovedSnapshotHash(invoiceId, sheetId, connectionString))
     Await Me.EditTblFatoraCoreAsync(True, 1, True)
     Me.SaveTblQaid()
     Return Await Me.WaitPendingInvoicePostingAsync("تعذر إعادة فتح الفاتورة للتعديل")

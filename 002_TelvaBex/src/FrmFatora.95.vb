@@ -114,7 +114,7 @@ Partial Public Class FrmFatora
 
             completeMarblePrintContext()
             printBranchID = GetPrintDecimal(invoicePrintContext.SavedHeaderRow, "BranchID", 0D)
-            report = Await Task.Run(Function() SilaCompanyInfoReader.ReportInfo(printBranchID))
+            report = Await Task.Run(Function() VelratoBranchInfoProvider.ReadInfoCaptured(printBranchID, printConn))
 
             completeMarblePrintContext()
             Dim layoutBytes() As Byte = Await FrmReportsDesigner.LoadLayoutXmlBytesReadOnlyCapturedAsync(RptMarbleInvoice.LayoutKey(mode), printDocumentType, printConn)

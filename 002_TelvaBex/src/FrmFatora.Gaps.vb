@@ -612,4 +612,48 @@ Partial Public Class FrmFatora
         End Using
     End Function
 
+    ' The journal snapshot committed for the approved invoice in this session (Nothing when none was
+    ' posted here), read before the invoice is reopened, as the approval path reads it.
+    Private Function LegacyApprovedSnapshotHash(invoice As Long, sheet As Long, connectionString As String) As String
+        Dim snapshot As String = Nothing
+        SyncLock PendingSaveQaidLock
+            JournalCommittedSnapshots.TryGetValue(InvoiceJournalTaskKey(invoice, sheet, connectionString), snapshot)
+        End SyncLock
+        Return snapshot
+    End Function
+
+    ' The items the manufacturing product picker offers: the live items that have a recipe (TblTarkeba
+    ' rows naming them as the product). The picker itself applies the book's item groups.
+    Private Shared Function GetManufacturingProductItemIds(connectionString As String, sheet As Long) As Long()
+        Dim ids As New List(Of Long)
+        Using con As New SqlClient.SqlConnection(connectionString),
+              command As New SqlClient.SqlCommand("SELECT DISTINCT r.MontajID FROM dbo.TblTarkeba r JOIN dbo.TblItem i ON i.ItemID=r.MontajID WHERE ISNULL(i.Del,0)<>1", con)
+            con.Open()
+            Using reader = command.ExecuteReader()
+                While reader.Read()
+                    ids.Add(Convert.ToInt64(reader(0), Globalization.CultureInfo.InvariantCulture))
+                End While
+            End Using
+        End Using
+        Return ids.ToArray()
+    End Function
+
+    ' A new manufacturing output for the picked item: its name and default unit, one unit made.
+    Private Shared Function GetManufacturingBatchOutputByItemId(connectionString As String, itemId As Long) As SilaManufacturingBatchOutput
+        Using con As New SqlClient.SqlConnection(connectionString),
+              command As New SqlClient.SqlCommand("SELECT TOP(1) i.ItemName, u.UnitID, u.UnitKmia FROM dbo.TblItem i LEFT JOIN dbo.TblUnity u ON u.ItemID=i.ItemID AND u.UnitDefult=1 WHERE i.ItemID=@item", con)
+            command.Parameters.Add("@item", SqlDbType.BigInt).Value = itemId
+            con.Open()
+            Using reader = command.ExecuteReader()
+                If Not reader.Read() Then Throw New InvalidOperationException("الصنف المختار غير موجود.")
+                Return New SilaManufacturingBatchOutput With {
+                    .ItemID = itemId,
+                    .ItemName = Convert.ToString(reader(0), Globalization.CultureInfo.CurrentCulture),
+                    .UnitID = If(reader.IsDBNull(1), 0L, Convert.ToInt64(reader(1), Globalization.CultureInfo.InvariantCulture)),
+                    .UnitFactor = If(reader.IsDBNull(2), 1D, Convert.ToDecimal(reader(2), Globalization.CultureInfo.InvariantCulture)),
+                    .Quantity = 1D}
+            End Using
+        End Using
+    End Function
+
 End Class
