@@ -25,8 +25,8 @@ Partial Class FrmFatora
         Dim documentOutputs = GetManufacturingBatchOutputs()
         ' The mode, anchor and relative-value flag are read once here, so later UI changes during
         ' the awaits do not mix into this request.
-        Dim submittedMode As String = ManufacturingBatchAllocationMode
-        Dim submittedAnchorMovementID As String = ManufacturingBatchAnchorMovementID
+        Dim submittedMode As SilaInvoiceExpenseAllocationMode = ManufacturingBatchAllocationMode
+        Dim submittedAnchorMovementID As Long? = ManufacturingBatchAnchorMovementID
         Dim submittedSnapshot = ManufacturingBatchSnapshot
         Dim submittedUseRelativeValue As Boolean = _manufacturingProductsUi.RelativeValue
 
@@ -45,11 +45,10 @@ Partial Class FrmFatora
                     ' item.
                     Dim itemID = item.ItemID
                     Dim unitID = item.UnitID
-                    item.EstimatedUnitPrice = Await Task.Run(Function() OBJ.GetMaterialAvcoUnitCost(
+                    item.EstimatedUnitPrice = Await Task.Run(Function() SilaManufacturingBatchService.ReadEstimatedUnitPrice(
+                        flowLabel,
                         itemID,
-                        12,
-                        unitID,
-                        TelvaBexModule.User))
+                        unitID))
                 End If
 
                 item.UseRelativeValueAllocation = submittedUseRelativeValue
@@ -71,10 +70,9 @@ Partial Class FrmFatora
                     flowLabel,
                     invoiceID,
                     documentType,
-                    Function(actor) OBJ.LoadManufacturingBatchAsync(
-                        actor,
-                        Me,
-                        documentOutputs),
+                    Function(snapshot) SilaManufacturingBatchService.SaveDraft(
+                        flowLabel, invoiceID, documentType, documentOutputs,
+                        submittedMode, submittedAnchorMovementID, If(snapshot, submittedSnapshot)),
                     documentOutputs,
                     False)
                 ' No draft came back, so the selector is reset to the stored document's mode.
@@ -89,12 +87,14 @@ Partial Class FrmFatora
                 End If
             Else
                 draft = Await Task.Run(Function() _
-                    OBJ.RedistributeManufacturingBatchDraft(
+                    SilaManufacturingBatchService.SaveDraft(
                         flowLabel,
                         invoiceID,
                         documentType,
+                        documentOutputs,
                         submittedMode,
-                        submittedAnchorMovementID))
+                        submittedAnchorMovementID,
+                        submittedSnapshot))
                 If ManufacturingBatchContextCurrent(
                     requestedObserverVersion, flowLabel, invoiceID, documentType) Then
                     ApplyManufacturingBatchDocument(
