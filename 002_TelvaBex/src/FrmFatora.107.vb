@@ -98,7 +98,7 @@ Partial Public Class FrmFatora
             ' The guard runs before and after each background step, not only once.
             companyGuard.Invoke()
             Dim pn As VelratoMarbleInvoicePrintSnapshot = Await Task.Run(Function()
-                                                                           Return marbleLoaderContext.LoadInvoicePrintSnapshot(savedFatoraId, savedDocumentType, FatoraWage)
+                                                                           Return marbleLoaderContext.ReadInvoiceWagesSheet(savedFatoraId, savedDocumentType, Nothing)
                                                                        End Function)
             ' The snapshot is disposed at End Using, so the lines and header are copied out to
             ' outlive it.
@@ -158,7 +158,7 @@ Partial Public Class FrmFatora
             Dim branchId As Decimal = GetPrintDecimal(readContext.SavedHeaderRow, "BranchID", 0D)
 
             pCompany = Await Task.Run(Function()
-                                          Return marbleLoaderContext.LoadCompany(branchId)
+                                          Return VelratoBranchInfoProvider.ReadInfoCaptured(branchId, dbName)
                                       End Function)
 
             companyGuard.Invoke()

@@ -54,7 +54,7 @@ Partial Public Class FrmFatora
             End If
             If Don Then
                 If FormType_Number = 1 AndAlso FatoraType.SelectedIndex <> 2 AndAlso InvoiceGridHasSlabLines() AndAlso Not VelratoSlabSubPacks.CanSplit() Then
-                    Dim slabSplitMessage = Await Task.Run(Function() VelratoSlabSubPacks.GetUnavailabilityMessage())
+                    Dim slabSplitMessage = Await Task.Run(Function() VelratoSlabSubPacks.ReadShortageText(expectedConnection, expectedDocumentId, expectedDocumentType))
                     ' An empty message lets approval continue.
                     If slabSplitMessage.Length > 0 Then
                         XtraMessageBox.Show(Me, slabSplitMessage, "الحزم الفرعية", MessageBoxButtons.OK, MessageBoxIcon.Warning)

@@ -1361,13 +1361,13 @@ Partial Public Class FrmFatora
                                         End If
                                     Next
                                 ElseIf ProgDr("GroupTalabyaPrinter") = 1 Then
-                                    Dim CategoryDT As DataTable = ReadSavedKitchenPrintData(CurrentReadContext, Function(conn, tran) ReadKitchenCategoryPrinters(conn, tran, CurrentFatoraId, CurrentReadContext))
+                                    Dim CategoryDT As DataTable = ReadSavedKitchenPrintData(CurrentReadContext, Function(conn, tran) SilaTalabyaPrintPlanner.FetchGroupBuckets(conn, CurrentFatoraId, CurrentReadContext.Journal.DocumentType, tran))
                                     For i As Integer = 0 To CategoryDT.Rows.Count - 1
                                         Dim GroupRep As New RptTalabia_Group()
                                         Dim CategoryID As Object = OBJ.ToDec(CategoryDT.Rows(i).Item("ItemCategoryID"))
                                         Dim CategoryPrinter As String = Convert.ToString(CategoryDT.Rows(i).Item("ItemPrinter"))
                                         If SilaTalabyaPrintPlanner.ShouldPrintTicket(CategoryPrinter) Then
-                                            Dim CategoryItemsDT As DataTable = ReadSavedKitchenPrintData(CurrentReadContext, Function(conn, tran) ReadKitchenCategoryItems(conn, tran, CurrentFatoraId, CurrentReadContext, CategoryID, CategoryPrinter))
+                                            Dim CategoryItemsDT As DataTable = ReadSavedKitchenPrintData(CurrentReadContext, Function(conn, tran) SilaTalabyaPrintPlanner.FetchGroupDetails(conn, CurrentFatoraId, CurrentReadContext.Journal.DocumentType, CategoryID, CategoryPrinter, tran))
                                             If CategoryItemsDT.Rows.Count > 0 Then
                                                 GroupRep.DataSource = CategoryItemsDT
                                                 If AddedFatoraNote <> "" Then
@@ -1387,12 +1387,12 @@ Partial Public Class FrmFatora
 
                                 ' Bar tickets always print after the kitchen tickets, one per bar
                                 ' printer, whatever the grouping setting.
-                                Dim BarDT As DataTable = ReadSavedKitchenPrintData(CurrentReadContext, Function(conn, tran) ReadBarPrinters(conn, tran, CurrentFatoraId, CurrentReadContext))
+                                Dim BarDT As DataTable = ReadSavedKitchenPrintData(CurrentReadContext, Function(conn, tran) SilaTalabyaPrintPlanner.FetchBarPrinterBuckets(conn, CurrentFatoraId, CurrentReadContext.Journal.DocumentType, tran))
                                 For i As Integer = 0 To BarDT.Rows.Count - 1
                                     Dim BarPrinter As String = Convert.ToString(BarDT.Rows(i).Item("ItemBarPrinter"))
                                     If SilaTalabyaPrintPlanner.ShouldPrintTicket(BarPrinter) Then
                                         Dim BarRep As New RptTalabia_Group()
-                                        Dim BarItemsDT As DataTable = ReadSavedKitchenPrintData(CurrentReadContext, Function(conn, tran) ReadBarPrinterItems(conn, tran, CurrentFatoraId, CurrentReadContext, BarPrinter))
+                                        Dim BarItemsDT As DataTable = ReadSavedKitchenPrintData(CurrentReadContext, Function(conn, tran) SilaTalabyaPrintPlanner.FetchBarPrinterDetails(conn, CurrentFatoraId, CurrentReadContext.Journal.DocumentType, BarPrinter, tran))
                                         If BarItemsDT.Rows.Count > 0 Then
                                             Dim BarPrinterName As String = BarPrinter.Trim()
                                             ' The name is checked again after trimming, because a

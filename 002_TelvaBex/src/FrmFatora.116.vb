@@ -39,7 +39,7 @@ Partial Public Class FrmFatora
             ' goes there.
             Dim printerSettings As New PrinterSettings()
             Dim PrinterName As String = printerSettings.PrinterName
-            Dim Rpt As New RptFatora_Taslem_Gartefen()
+            Dim Rpt As New RptFatora_Gartefen()
 
 
             Dim Condition = ""

@@ -100,7 +100,7 @@ Partial Public Class FrmFatora
                                                   colSum.Visible
 
                     Using printingSystem1 As New DevExpress.XtraPrinting.PrintingSystem()
-                        Using printableComponentLink1 As DevExpress.XtraPrinting.Link = SilaRtlTablePrint.CreateLink(printingSystem1, printDetailsTable, AddressOf DetailsColumnWidth)
+                        Using printableComponentLink1 As DevExpress.XtraPrinting.Link = SilaRtlTablePrint.CreateLink(printingSystem1, printDetailsTable, Function(area) DrawSavedInvoicePrintHeader(area, readContext, showTotalInDetailsPrint))
                             AddHandler printableComponentLink1.CreateMarginalFooterArea, AddressOf Link_CreateMarginalFooterArea
                             printableComponentLink1.Margins.Bottom = 90.0F
                             printableComponentLink1.Margins.Top = 5.0F

@@ -96,7 +96,7 @@ Partial Public Class FrmFatora
                         ' form controls.
                         Dim connectionString As String = OBJ.SQLconn.ConnectionString
                         Dim MovIN As Decimal? = Await Task.Run(Function()
-                                                                   Return MovementCostcysarexRes(itemIdForCost, treeIdForCost, currencyForCost, connectionString)
+                                                                   Return VelratoFatoraLastSalePrice.TryGetLastSaleUnitPrice(connectionString, CLng(itemIdForCost), CLng(treeIdForCost), CLng(currencyForCost), 0, 0)
                                                                End Function)
                         If itemCode <> OBJ.ToDec(ItemID.Text) OrElse CurrIDBeforeSelect <> OBJ.ToDec(CurrID.Text) OrElse CurrSarfBeforeSelect <> OBJ.ToDec(CurrSarf.Text) OrElse TreeIDBeforeSelect <> OBJ.ToDec(TreeID.Text) OrElse FatoraSarTypeBeforeSelect <> FatoraSarType.SelectedIndex OrElse FormTypeBeforeSelect <> FormType_Number Then
                             Exit Function

@@ -163,7 +163,7 @@ EndFun:
             ' The selected rows are read before the await, so selection changes made later do not
             ' change which lines are deleted.
             Dim RowHandles() As Integer = GridView1.GetSelectedRows()
-            Await RunTrackedUserItemEntryAsync(Function() DeleteItemsFromUserAsyncCore(RowHandles, askPlainConfirmation))
+            Await RunTrackedUserItemEntryAsync(Function() DeleteSelectedInvoiceItemsAsync(True, RowHandles, askPlainConfirmation))
         End If
     End Function
 

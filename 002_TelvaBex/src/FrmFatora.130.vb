@@ -49,7 +49,7 @@ Partial Public Class FrmFatora
         Dim sheetNumber As Long = CType(DocumentType_Sheet, Long)
         Dim formNumber As Integer = CType(FormType_Number, Integer)
         Dim connectionString As String = OBJ.SQLconn.ConnectionString
-        Dim authorityToken As SilaMiddlewareAuthorityToken = SilaQaidDocumentCommandService.CurrentAuthority.TryCapture()
+        Dim authorityToken As SilaQaidDocumentCommandService.CurrentAuthority = SilaQaidDocumentCommandService.CurrentAuthority.TryCapture()
 
         ' Without a captured authority, throw before any data is changed.
         If authorityToken Is Nothing Then Throw New UnauthorizedAccessException("تعذر التحقق من صلاحية تعليق المستند.")

@@ -98,7 +98,7 @@ Partial Public Class FrmFatora
         Try
             Dim preview = Await RunWithValuationProgressAsync(
                 "جارٍ حساب أثر التصنيع على الحركات اللاحقة…",
-                Function() ItemCostReplayService.Preview(connectionString, sourceDocumentNumber, sourceDocumentType))
+                Function() SilaBackdatedCostReplay.Preview(connectionString, sourceDocumentNumber, sourceDocumentType, userNumber))
             ' The preview belongs to the captured document. If the form was closed or switched, it
             ' is dropped without a message.
             If IsDisposed OrElse connectionString <> OBJ.SQLconn.ConnectionString OrElse
@@ -145,7 +145,7 @@ Partial Public Class FrmFatora
             If XtraMessageBox.Show(Me, confirmation, ItemCostReplayCaption,
                 MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then Return
             Dim applied = Await RunWithValuationProgressAsync("جارٍ ترصيد الحركات اللاحقة",
-                Function() ItemCostReplayService.Apply(connectionString, sourceDocumentNumber,
+                Function() SilaBackdatedCostReplay.Run(connectionString, sourceDocumentNumber,
                     sourceDocumentType, userNumber))
             If IsDisposed Then Return
             ' History is written only on success and only when the result does not report

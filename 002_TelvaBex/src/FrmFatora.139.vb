@@ -260,7 +260,7 @@ Partial Public Class FrmFatora
 
         ' The ID is held in a local so the deferred copy uses the invoice that was picked.
         Dim selectedFatoraID = FrmSearchFatoraPayShra.FatoraID
-        Await RunTrackedUserItemEntryAsync(Function() ClearAndCopyItems(selectedFatoraID, DocumentType_SheetX, PayShraName))
+        Await RunTrackedUserItemEntryAsync(Function() GetFatoraDetailsAsync(selectedFatoraID, DocumentType_SheetX, PayShraName))
     End Sub
 
 End Class

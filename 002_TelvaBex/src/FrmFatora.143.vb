@@ -110,7 +110,7 @@ Partial Public Class FrmFatora
             If newFatoraID <= 0 Then Exit Sub
             Dim foundEnterNo As Long = 0
             Await Task.Run(Sub()
-                               Dim jr As New clsFatoras With {.ConnectionString = SqlConnectionstring}
+                               Dim jr As New clsFatoras With {.ConnectionString = MedicalClinicalSql.ConnectionString()}
                                Dim t4 = jr.SelectDocLocalVisit(newFatoraID)
                                If t4 Is Nothing OrElse t4.Rows.Count = 0 Then Exit Sub
                                For Each row As DataRow In t4.Rows

@@ -65,7 +65,7 @@ Partial Public Class FrmFatora
             Me.BtnOrderPathHistory.Enabled = False
 
             Dim snapshot = Await Task.Run(
-                Function() VelratoFatoraOrderPathService.GetSnapshot(Me.DocumentType_Sheet, invoiceId))
+                Function() New VelratoFatoraOrderPathService(connectionString).Load(Me.DocumentType_Sheet, invoiceId))
 
             ' The read ran off the UI thread, so every input is checked again: the same invoice,
             ' document type and connection, and no save started or failed in the meantime.

@@ -39,8 +39,7 @@ Partial Public Class FrmFatora
             End If
             Dim snap As SilaOrderStripSnapshot
             Try
-                snap = Await Task.Run(Function() SilaOrderWorkflowEngine.Read(
-                        connStr, sheet, doc, SilaOrderWorkflowEngine.OrderTypeOf(Me.OrderWfBookType)))
+                snap = Await Task.Run(Function() VelratoOrderWorkflowScreenService.LoadStrip(connStr, sheet, doc))
             Catch ex As Exception
                 VelratoFailureDiagnostics.Capture(ex, "FrmFatora.ReadOrderWorkflowStrip", "", Nothing)
                 snap = SilaOrderStripSnapshot.Inactive()
@@ -94,7 +93,7 @@ Partial Public Class FrmFatora
         Try
             Me.UseWaitCursor = True
             Dim res As SilaOrderStateResult = Await Task.Run(
-                Function() SilaOrderCommands.ChangeOrderState(connStr, sheet, doc, verb, actor:=actor))
+                Function() VelratoOrderWorkflowScreenService.RunOrderCommand(connStr, sheet, doc, verb, actor:=actor))
             ' A non-Done outcome with a blank message shows nothing. Permission and
             ' large-approval refusals get a warning icon, other outcomes an info icon.
             If res.Outcome <> SilaOrderCommandOutcome.Done AndAlso Not String.IsNullOrWhiteSpace(res.Message) Then

@@ -38,7 +38,7 @@ Partial Public Class FrmFatora
             ' read is pending.
             guard.Invoke()
             Using snapshot As VelratoMarbleInvoicePrintSnapshot =
-                Await Task.Run(Function() factoryService.GetPrintSnapshotByFatoraID(invoiceId, documentType))
+                Await Task.Run(Function() factoryService.ReadInvoicePrintSnapshot(invoiceId, documentType, False, False, True))
                 guard.Invoke()
                 ' OrElse short-circuits, so Rows(0) is read only when exactly one header row came
                 ' back.
@@ -59,7 +59,7 @@ Partial Public Class FrmFatora
             End Using
             guard.Invoke()
             Dim companyId As Decimal = GetPrintDecimal(context.SavedHeaderRow, "BranchID", 0D)
-            companyTable = Await Task.Run(Function() factoryService.GetBestCompanyInfo(companyId))
+            companyTable = Await Task.Run(Function() VelratoBranchInfoProvider.ReadInfoCaptured(companyId, connectionString))
             guard.Invoke()
             Dim layoutBytes() As Byte = Await FrmReportsDesigner.LoadLayoutXmlBytesReadOnlyCapturedAsync(RptMarbleWorkOrderSketch.LayoutKey(), documentType, connectionString)
             guard.Invoke()
