@@ -41,7 +41,7 @@ Partial Public Class FrmFatora
             If VelratoStoreAvailability.IsAvailable Then
                 Dim storeRepository = SilaStoreDesktop.Repository()
                 Dim storageDocumentType = Me.DocumentType_Sheet
-                storeStage = Await Task.Run(Function() storeRepository.GetManagedFatoraOrderStageAsync(invoiceId, storageDocumentType))
+                storeStage = Await Task.Run(Function() ReadStoreOrderStatusFor(invoiceId, storageDocumentType, storeRepository))
                 If Me.IsDisposed OrElse Me.Disposing OrElse refreshVersion <> Me._orderPathRefreshVersion OrElse _
                    Not invoiceId = CLng(OBJ.ToDec(Me.FatoraID.Text, Nothing)) Then Return
             End If

@@ -161,7 +161,7 @@ Partial Public Class FrmFatora
             Dim targets = Await Task.Run(
                 Function() VelratoOrderDocumentFactory.OrderTargetBooks(
                     connStr, targetBook,
-                    TelvaBexModule.KULLANUCISIFIRNO, branchScope))
+                    actor, branchScope))
             ' Reset before any dialog so the message box or picker gets a normal cursor.
             Me.UseWaitCursor = False
             If targets.Count = 0 Then

@@ -17,6 +17,30 @@ Partial Public Class FrmFatora
         If Not String.IsNullOrWhiteSpace(result) Then Throw New InvalidOperationException(result)
     End Function
 
+    ' Moves the production output row of a saved manufacturing memo to another store. A memo read
+    ' with a snapshot must still match it, so a change made elsewhere meanwhile is refused.
+    Private Function SaveUserChangeStoreIdAsync(expectedSnapshot As String, connectionString As String, invoice As Long,
+                                                sheet As Long, newStoreID As Long) As Task
+        Return Task.Run(Sub()
+                            Using connection As New SqlConnection(connectionString)
+                                connection.Open()
+                                Using transaction = connection.BeginTransaction(IsolationLevel.Serializable)
+                                    If Not String.IsNullOrWhiteSpace(expectedSnapshot) AndAlso
+                                       Not String.Equals(expectedSnapshot, SilaInvoiceDocumentPostingService.CaptureSnapshot(connection, transaction, invoice, sheet, 14), StringComparison.Ordinal) Then
+                                        Throw New DBConcurrencyException("تغير المستند في جلسة أخرى؛ أعد تحميله قبل تغيير مخزن الإنتاج.")
+                                    End If
+                                    Using command As New SqlCommand("UPDATE dbo.TblFatoraHaraka SET StoreID=@store WHERE FatoraID=@invoice AND DocumentType=@sheet AND ISNULL(IsEntajRow,0)=1", connection, transaction)
+                                        command.Parameters.Add("@store", SqlDbType.BigInt).Value = newStoreID
+                                        command.Parameters.Add("@invoice", SqlDbType.BigInt).Value = invoice
+                                        command.Parameters.Add("@sheet", SqlDbType.BigInt).Value = sheet
+                                        If command.ExecuteNonQuery() = 0 Then Throw New DBConcurrencyException("لم يُعثر على سطر الإنتاج في المستند.")
+                                    End Using
+                                    transaction.Commit()
+                                End Using
+                            End Using
+                        End Sub)
+    End Function
+
     Friend Enum SearchType
         Normal
     End Enum
