@@ -41,7 +41,7 @@ Partial Public Class FrmFatora
             If VelratoStoreAvailability.IsAvailable Then
                 Dim storeRepository = SilaStoreDesktop.Repository()
                 Dim storageDocumentType = Me.DocumentType_Sheet
-                storeStage = Await Task.Run(Function() storeRepository.GetManagedFatoraOrderStageAsync(invoiceId, storageDocumentType))
+                storeStage = Await Task.Run(Function() ReadStoreOrderStatusFor(invoiceId, storageDocumentType, storeRepository))
                 If Me.IsDisposed OrElse Me.Disposing OrElse refreshVersion <> Me._orderPathRefreshVersion OrElse _
                    Not invoiceId = CLng(OBJ.ToDec(Me.FatoraID.Text, Nothing)) Then Return
             End If
@@ -65,7 +65,7 @@ Partial Public Class FrmFatora
             Me.BtnOrderPathHistory.Enabled = False
 
             Dim snapshot = Await Task.Run(
-                Function() VelratoFatoraOrderPathService.GetSnapshot(Me.DocumentType_Sheet, invoiceId))
+                Function() New VelratoFatoraOrderPathService(connectionString).Load(Me.DocumentType_Sheet, invoiceId))
 
             ' The read ran off the UI thread, so every input is checked again: the same invoice,
             ' document type and connection, and no save started or failed in the meantime.
