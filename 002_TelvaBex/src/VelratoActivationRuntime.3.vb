@@ -172,7 +172,7 @@ Partial Public Module SilaActivationRuntime
             ' When a storage root override is set, only the journal is reconciled. Registry and
             ' Program Files are not scanned.
             If Not String.IsNullOrEmpty(JsonActivationHelper.StorageRootOverride) Then
-                Return JsonActivationHelper.WithActivationStoreLock(Function() StaleActivationJournal.ReconcileNow(startedUtc))
+                Return JsonActivationHelper.WithActivationStoreLock(Function() JsonActivationHelper.CreateResetStore().ClearStaleMarkers(startedUtc))
             End If
             ' The set compares paths without regard to case, so the startup path, both registry
             ' views and the Program Files folders add each folder only once.
@@ -205,7 +205,7 @@ Partial Public Module SilaActivationRuntime
                 End Try
             Next
             Dim result = JsonActivationHelper.WithActivationStoreLock(
-                Function() StaleActivationJournal.ReconcileNow(startedUtc, candidateRoots))
+                Function() JsonActivationHelper.CreateResetStore().ClearStaleMarkers(startedUtc, candidateRoots))
             Dim work = CaptureLicenseWork()
             ' The current grouped root is saved only after the reconcile has run.
             If work.Context IsNot Nothing Then VelratoGroupedRootResolver.SaveCurrent(work.Context.Paths)
@@ -273,7 +273,7 @@ Partial Public Module SilaActivationRuntime
             ' The work's currency and legacy availability are checked again while holding the
             ' gate, because RepairStandaloneIdentity can be reached after an unlocked check.
             If Not IsLicenseWorkCurrent(work) OrElse Not CanUseLegacy() Then Return StaleGroupedRefresh()
-            Return LegacyEntry(Function() RepairStandaloneIdentity())
+            Return LegacyEntry(Function() (New dtp With {.work = work}).Run())
         End SyncLock
     End Function
 

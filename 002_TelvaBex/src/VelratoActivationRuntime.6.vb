@@ -332,52 +332,26 @@ Partial Public Module SilaActivationRuntime
                 Function()
                     Dim existing = plan.Journal.Read()
                     Dim intent = If(existing,
-                        New VelratoActivationReplacementIntent() With {
-                            .BusinessId = plan.BusinessId,
-                            .Code = plan.Discovery.Response.Request.ActivationCode,
-                            .PreviousBusinessId = plan.PreviousBusiness,
-                            .PreviousCode = plan.PreviousCode,
-                            .RelatedBusinesses = plan.Related.ToList()})
+                        New VelratoActivationReplacementIntent(Guid.NewGuid(),
+                            plan.Discovery.Response.Request.ActivationCode,
+                            plan.PreviousCode,
+                            plan.BusinessId,
+                            plan.PreviousBusiness,
+                            Date.UtcNow, False, False,
+                            plan.Related))
 
                     Dim current = plan.Discovery.Response
-                    result.Service = New VelratoActivationReplacementService(
-                        GetActivationConnectionString(8))
                     If existing Is Nothing Then
-                        If current.Outcome = SilaGroupedOutcome.Ungrouped Then
-                            result = result.Service.ReplaceUngrouped(
-                                plan.Journal.Paths.AppCode,
-                                intent.Code,
-                                GetCurrentDeviceFingerprint(),
-                                VelratoManagedRuntime.ProductCode,
-                                intent.BusinessId,
-                                intent.PreviousCode,
-                                ownerName)
-                        ElseIf plan.Discovery.Work.Route = SilaLicenseRoute.Grouped Then
-                            result = result.Service.ReplaceFromGroup(
-                                plan.Journal.Paths.AppCode,
-                                intent.Code,
-                                GetCurrentDeviceFingerprint(),
-                                intent.BusinessId,
-                                intent.PreviousCode,
-                                ownerName)
-                        ElseIf PeekStoredActivation() OrElse IsActivationResetPending Then
-                            result = result.Service.ReplaceLegacy(
-                                plan.Journal.Paths.AppCode,
-                                intent.Code,
-                                GetCurrentDeviceFingerprint(),
-                                intent.BusinessId,
-                                intent.PreviousCode,
-                                ownerName)
+                        If current.Outcome = SilaGroupedOutcome.Ungrouped OrElse
+                           plan.Discovery.Work.Route = SilaLicenseRoute.Grouped OrElse
+                           PeekStoredActivation() OrElse IsActivationResetPending Then
+                            ' The server exchange, the journal mark and the local save run as one
+                            ' operation. The intent is written once the server accepted and before
+                            ' local state is changed, so if the local save then fails,
+                            ' ResumePendingActivationReplacement can find it still open.
+                            intent = CompleteStandaloneReplacement(plan, intent, ownerName, result)
                         Else
                             result.Status = "NO_REPLACEMENT_REQUIRED"
-                        End If
-
-                        If result.Allowed Then
-                            ' The intent is written only for plans that needed confirmation, and
-                            ' before local state is changed. If the local save then fails,
-                            ' ResumePendingActivationReplacement can find it still open.
-                            If plan.NeedsConfirmation Then plan.Journal.Write(intent)
-                            intent = CompleteStandaloneReplacement(plan, intent, ownerName, result)
                         End If
                     ElseIf current.Outcome = SilaGroupedOutcome.Ungrouped AndAlso
                            existing.Code = intent.Code AndAlso
@@ -388,7 +362,7 @@ Partial Public Module SilaActivationRuntime
                         result.Status = "STALE_REPLACEMENT_JOURNAL"
                     End If
 
-                    If result.Allowed AndAlso intent IsNot Nothing Then plan.Journal.MarkCompleted(intent)
+                    If result.Allowed AndAlso intent IsNot Nothing Then plan.Journal.Complete(intent)
                     Return result
                 End Function)
         Catch ex As Exception
@@ -414,40 +388,10 @@ Partial Public Module SilaActivationRuntime
         ByVal ownerName As String,
         ByVal result As SilaActivationReplacementResult) As VelratoActivationReplacementIntent
 
+        ' The server replacement, the journal mark, the local save and the grouped release are
+        ' the runtime's replacement operation (dte), run in the session's replacement transaction.
         Return LicenseSession.WithReplacementTransaction(
-            Function()
-                Dim paths = LicenseSession.ReplacementPaths
-                Dim coordinator As SilaGroupedCoordinator = Nothing
-                Dim response = result.Response
-                Dim management = result.Management
-                If SilaCloudRuntime.SaveManagedActivation(response, paths) = True Then
-                    result.ManagedSaved = True
-                    ' Sentinels are pruned only after the managed activation saved. A failed save
-                    ' leaves them in place.
-                    SilaGroupedCoordinator.PruneGroupedSentinelsForBusiness(paths, intent.BusinessId, intent.PreviousBusinessId)
-                    SilaGroupedCoordinator.RemoveGroupedSentinels(paths, intent.RelatedBusinesses)
-                    If management Is Nothing Then
-                        coordinator = New SilaGroupedCoordinator(paths, Nothing, Nothing)
-                        management = coordinator.BuildManagement(
-                            response,
-                            result.Work,
-                            If(paths.AppCode = "32", 5, 1),
-                            VelratoModernLicensing.IsLegacyTrialCodeRoute(result.Work))
-                    End If
-
-                    ApplyManagedLicenseContext(
-                        ownerName,
-                        result.Work,
-                        response,
-                        management)
-                    RecordLicenseAttempt(result.Work, response, management)
-                    ' Cached work is dropped so the next capture sees the new licence context.
-                    InvalidateLicenseWork()
-                Else
-                    ensureNavig()
-                End If
-                Return intent
-            End Function)
+            Function() (New dte With {.plan = plan, .intent = intent, .result = result, .previousCode = ownerName}).Run())
 
     End Function
 
@@ -460,14 +404,16 @@ Partial Public Module SilaActivationRuntime
         Return coordinator.WithExplicitReplacement(
             Function()
                 ' A failed grouped save returns False without reloading the company list.
-                If Not SaveGroupedBusinessActivation(intent.Code, business, paths) Then Return False
+                If Not (New dtf With {.groupedCoordinator = coordinator, .businessId = business, .intent = intent, .paths = paths}).Run() Then Return False
 
                 ' This can run off the UI thread, so the list reload is marshalled to the
                 ' control's thread.
-                If main.companyComboBox.InvokeRequired Then
-                    main.companyComboBox.Invoke(Sub() main.loadCompanyList())
+                Dim main = Application.OpenForms.OfType(Of FrmChoseCombany)().FirstOrDefault()
+                If main Is Nothing Then Return True
+                If main.GridControl1.InvokeRequired Then
+                    main.GridControl1.Invoke(Sub() main.show_company())
                 Else
-                    main.loadCompanyList()
+                    main.show_company()
                 End If
                 Return True
             End Function)

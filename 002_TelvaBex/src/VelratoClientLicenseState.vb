@@ -143,7 +143,7 @@ Public NotInheritable Class VelratoClientLicenseState
             lastServerUtc As DateTime,
             serverUtcWasSupplied As Boolean,
             decisionUtc As DateTime?) As Boolean
-        Return SilaLicenseAuthorityPolicy.Classify(resultCode, decisionClass, stopScope, decisionUtc).Kind = LicenseRuntimeKind.Active AndAlso
+        Return SilaLicenseAuthorityPolicy.Classify(resultCode, decisionClass, stopScope, decisionUtc).Kind = SilaLicenseAuthorityKind.Active AndAlso
             ParseLicenseKind(licenseKindText) <> LicenseKind.Unknown AndAlso
             String.Equals(licenseStatus, "Active", StringComparison.OrdinalIgnoreCase) AndAlso
             serverUtcWasSupplied AndAlso

@@ -658,8 +658,8 @@ Public Class frmActivate
                 Net.Dns.GetHostName(), TelvaBexVersion, _enteredPassword, modernState, Guid.Empty, Nothing, Guid.Empty)
             If serviceHandled AndAlso modernState IsNot Nothing Then
                 ' Local state is written only when the modern result is successful and its
-                ' authority decision is Executable.
-                If modernState.IsSuccessful AndAlso modernState.AuthorityDecision.Kind = VelratoActivationWriteKind.Executable Then
+                ' authority decision is Active.
+                If modernState.IsSuccessful AndAlso modernState.AuthorityDecision.Kind = SilaLicenseAuthorityKind.Active Then
                     SilaActivationRuntime.SaveModernLicenseState(modernState, _enteredCode, _enteredOwner, UserInfo.Machine_Serial.Value(), True)
                     If Not String.IsNullOrWhiteSpace(_enteredOwner) Then
                         modernService.TryRegisterActivationIdentity(My.Settings.ApplicationName_, _enteredCode, UserInfo.Machine_Serial.Value(), _enteredOwner)
