@@ -96,7 +96,7 @@ Partial Public Class FrmMakhzonMelsavel
             ' below reads the current one each time it is called.
             Dim connectionString As String = TelvaBexModule.OBJ.SQLconn.ConnectionString
             Dim caret = VelratoNumberFormat.Capture(connectionString)
-            Dim formatVisibility As Func(Of Boolean) = Function() VelratoNumberFormat.IsVisible(caret)
+            Dim formatVisibility As Func(Of Boolean) = Function() caret.BelongsTo(TelvaBexModule.OBJ.SQLconn.ConnectionString)
             _reportFooterPresenter.ConfigureCapturedNumbers(caret, formatVisibility)
             _reportNumberGrid = VelratoNumberDisplayHooks.AttachGridCaptured(
                 Me,

@@ -691,7 +691,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
                 resourceScope.EnsureCurrent()
             End If
 
-            Dim reservation As IVelratoWhatsAppWorkerQuiescenceReservation = Nothing
+            Dim reservation As ISilaWhatsAppWorkerQuiescenceReservation = Nothing
             ' Workers are drained only when the link replaces a different bound session.
             If preview.ReplacesOtherSession Then
                 reservation = Await _quiescence.SuspendAndDrainAsync(cancellationToken).ConfigureAwait(False)
@@ -752,7 +752,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
         Using operationLock = Await _coordinator.AcquireAsync(cancellationToken).ConfigureAwait(False)
             If resourceScope IsNot Nothing Then resourceScope.EnsureCurrent()
             Dim expected = RequireUnboundState(expectedUser)
-            Dim discovery = RequireCapability(Of IVelratoWhatsAppRemoteSessionDiscoveryProvider)()
+            Dim discovery = RequireCapability(Of ISilaWhatsAppRemoteSessionDiscoveryProvider)()
             Dim normalizedPhone = VelratoWhatsAppE164.Normalize(phoneNumber)
             If resourceScope IsNot Nothing Then resourceScope.EnsureCurrent()
             Dim sessions = Await discovery.ListRemoteSessionsAsync(cancellationToken).ConfigureAwait(False)
@@ -776,7 +776,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
         Using operationLock = Await _coordinator.AcquireAsync(cancellationToken).ConfigureAwait(False)
             If resourceScope IsNot Nothing Then resourceScope.EnsureCurrent()
             Dim expected = RequireUnboundState(expectedUser)
-            Dim discovery = RequireCapability(Of IVelratoWhatsAppRemoteSessionDiscoveryProvider)()
+            Dim discovery = RequireCapability(Of ISilaWhatsAppRemoteSessionDiscoveryProvider)()
             Dim normalizedPhone = VelratoWhatsAppE164.Normalize(phoneNumber)
             If resourceScope IsNot Nothing Then resourceScope.EnsureCurrent()
             Dim sessions = Await discovery.ListRemoteSessionsAsync(cancellationToken).ConfigureAwait(False)
@@ -1049,7 +1049,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
             Throw New InvalidOperationException("WA_BROKER_NOT_AVAILABLE")
         End If
         Using operationLock = Await _coordinator.AcquireAsync(cancellationToken).ConfigureAwait(False)
-            Dim reservation As IVelratoWhatsAppWorkerQuiescenceReservation = Nothing
+            Dim reservation As ISilaWhatsAppWorkerQuiescenceReservation = Nothing
             Dim expected As SilaWhatsAppCenterDeviceState = Nothing
             Dim sessionId As String = Nothing
             If resourceScope IsNot Nothing Then resourceScope.EnsureCurrent()
