@@ -433,16 +433,6 @@ Public Class VelratoWorkspaceChartBindingDefinition
                    Not String.IsNullOrWhiteSpace(ValueMember)
         End Get
     End Property
-
-    ''' <summary>The chart binder takes the same columns, captions and formats in its own definition.</summary>
-    Public Shared Widening Operator CType(value As VelratoWorkspaceChartBindingDefinition) As SilaWorkspaceChartBindingDefinition
-        If value Is Nothing Then Return Nothing
-        Return New SilaWorkspaceChartBindingDefinition With {
-            .ArgumentMember = value.ArgumentMember, .ValueMember = value.ValueMember, .ChartKind = value.ChartKind,
-            .DrilldownKey = value.DrilldownKey, .ArgumentCaption = value.ArgumentCaption, .ValueCaption = value.ValueCaption,
-            .ArgumentFormatString = value.ArgumentFormatString, .ValueFormatString = value.ValueFormatString,
-            .Availability = value.Availability}
-    End Operator
 End Class
 
 Partial Public Class VelratoWorkspaceDashboardSnapshot
