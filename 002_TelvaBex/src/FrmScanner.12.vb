@@ -25,34 +25,8 @@ Partial Public Class FrmScanner
             ' Setting busy before any await makes repeated clicks and drops exit early until
             ' Finally clears it.
             busy = True : ApplyAvailability() : UpdateGroupCounts()
-            Await Task.Run(
-                Sub()
-                    With VelratoArchive
-                        ' UPDLOCK with HOLDLOCK keeps the matched group rows locked until the
-                        ' transaction ends, so a concurrent change waits instead of interleaving.
-                        .CmdText = ";WITH locked AS (" &
-                            "SELECT ItemGroup FROM ArchiveGroupsTable WITH (UPDLOCK, HOLDLOCK)" &
-                            " WHERE ItemGroup = @Name OR ItemGroup LIKE @Replacement + N'[/]% ') "
-                        ' STUFF strips the old name plus the three-character " / " separator: name
-                        ' "A", file group "A / B / C", replacement "X" gives "X / B / C".
-                        If action = "Move" OrElse action = "Rename" Then .CmdText &= "UPDATE f SET FileGroup = CASE WHEN @ByRename = 1 THEN @Replacement + N' / ' + STUFF(f.FileGroup, 1, LEN(@Name) + 3, N'') " &
-                            "ELSE @Replacement END FROM FilesTable AS f" &
-                            " JOIN locked AS p ON (f.FileGroup = p.ItemGroup OR f.FileGroup LIKE p.ItemGroup + N'[/]% ')" &
-                            " WHERE f.IDNumber IN (" & String.Join(", ", chosen.Select(Function(x) x.IDNumber)) & ") ELSE 0 END," &
-                            " FileUpdatedAt = GETDATE() WHERE f.Deleted_At IS NULL;"
-                        If action = "Create" OrElse action = "CreateChild" OrElse action = "Rename" Then
-                            ' An empty @Name makes a top-level group; otherwise a child path, e.g.
-                            ' "Invoices" and "Paid" give "Invoices / Paid".
-                            .CmdText &= "INSERT INTO ArchiveGroupsTable ([ItemGroup], UserName) VALUES (IIF(@Name = N'', @NewGroupName, @Name + N' / ' + @NewGroupName), @UserName);"
-                        End If
-                        If action = "Delete" Then .CmdText &= "DELETE g FROM ArchiveGroupsTable AS g JOIN locked AS p ON g.ItemGroup = p.ItemGroup;"
-                        .ParaName = {"@Name", "@UserName", "@NewGroupName", "@Replacement", "@ByRename"}
-                        ' @ByRename picks the CASE branch: 1 rewrites the path prefix, 0 puts
-                        ' every chosen file directly into @Replacement.
-                        .ParaValue = {name, UserName, replacement, replacement, String.Equals(action, "Rename", StringComparison.OrdinalIgnoreCase)}
-                        .SqlConnection(2)
-                    End With
-                End Sub)
+            ' The store (or the service archive) locks the group rows and checks rights in one transaction.
+            Await Task.Run(Sub() PersistGroupChange(action, name, replacement, chosen))
             If action = "Move" OrElse action = "Rename" Then
                 For Each item In chosen
                     ' Substring keeps the suffix after the old name: name "A", replacement "X",

@@ -107,7 +107,7 @@ Partial Public Class FrmScanner
                     ' 20971520 is 20 × 1024 × 1024 bytes. The throw only records this file as
                     ' failed, and the loop goes on with the rest.
                     If serviceArchiveEnabled AndAlso New FileInfo(filePath).Length > 20971520L Then Throw New IOException("حد مرفقات الخدمة المستوردة 20 ميجابايت.")
-                    Dim entry = Await Task.Run(Function() VelratoArchive.FromFile(filePath, importContext))
+                    Dim entry = Await Task.Run(Function() staging.Capture(filePath, importContext))
                     entry.TypeIcon = TypeIcon(entry.FileType)
                     entries.Add(entry)
                 Catch ex As Exception

@@ -128,7 +128,7 @@ Partial Public Class FrmScanner
             Select Case IO.Path.GetExtension(path).ToLowerInvariant()
                 Case ".wav", ".mp3", ".m4a"
                     Dim sourcePath = If(entry.IDNumber > 0,
-                                        Await Task.Run(Function() archive.Materialize(IO.Path.Combine(entry.IDNumber.ToString(), entry.FileName))),
+                                        Await Task.Run(Function() archiveStore.AudioCaption(entry)),
                                         entry.FileName)
                     If version <> previewVersion OrElse disposedArchive Then
                         Exit Function

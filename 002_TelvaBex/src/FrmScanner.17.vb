@@ -141,10 +141,9 @@ Partial Public Class FrmScanner
             Dim activeStore = If(centerStore, SilaArchiveCenterRuntime.CreateStore)
             Dim activeReference = If(centerReference, New VelratoArchiveFileRef With {.Storage = archiveStore.StorageKind, .DocumentID = TempDocumentID, .DocumentType = TempDocumentType, .SourceKey = ArchiveSourceKey})
             Await Task.Run(Sub()
-                               Dim _item = activeStore.Item(activeReference)
                                ' Recording is allowed only when the user holds Delete access on
-                               ' the archive item.
-                               activeStore.EnsureAllowed(_item, ArchiveAccess.Delete, MedicalClinicalSql.UserNo())
+                               ' the archive item; reading it for Delete demands that right.
+                               activeStore.ReadFile(activeReference, SilaArchiveFolderRights.Delete)
                            End Sub)
             audioAllowed = True
         Catch ex As Exception

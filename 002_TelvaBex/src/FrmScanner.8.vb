@@ -38,12 +38,9 @@ Partial Public Class FrmScanner
         If IsDisposed OrElse disposedArchive Then Return
         Try
             Dim connectionString = OBJ.SQLconn.ConnectionString
-            ' The connection string is read on the UI thread first, and only the file read runs in
-            ' the background.
-            phoneUploadAvailable = Await Task.Run(Function()
-                                                       Dim setupText = ReadArchiveText(TelegramSetupStoragePath(connectionString))
-                                                       Return Not String.IsNullOrWhiteSpace(setupText)
-                                                   End Function)
+            ' The connection string is read on the UI thread first, and only the availability
+            ' check runs in the background.
+            phoneUploadAvailable = Await Task.Run(Function() SilaArchivePhoneUpload.Available(connectionString))
         Catch
             phoneUploadAvailable = False
         End Try

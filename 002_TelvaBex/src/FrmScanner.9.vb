@@ -143,7 +143,7 @@ Partial Public Class FrmScanner
             Try
                 ' Passing 0 returns events for every file; the list is then narrowed to the
                 ' focused note by matching AggregateID to NoteID as text.
-                Dim events As DataTable = Await Task.Run(Function() reviewStore.CorrectionAuditEvents(0))
+                Dim events As DataTable = Await Task.Run(Function() reviewStore.ReadEvents(0))
                 Dim timelineText As String = String.Join(Environment.NewLine & Environment.NewLine, events.AsEnumerable().Where(Function(eventRow) eventRow("AggregateID").ToString = row("NoteID").ToString).Select(Function(eventRow) eventRow("When").ToString & " — " & eventRow("User").ToString & Environment.NewLine & eventRow("Body").ToString))
                 XtraMessageBox.Show(timelineText, "تاريخ الملاحظة", MessageBoxButtons.OK)
             Catch ex As Exception

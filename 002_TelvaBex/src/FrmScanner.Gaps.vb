@@ -52,4 +52,21 @@ Partial Public Class FrmScanner
         Next
         Return info
     End Function
+
+    ''' <summary>
+    ''' The image at path scaled to fit width x height with its proportions kept; Nothing when the
+    ''' file is not on this machine. The file is read into memory so it is not held open.
+    ''' </summary>
+    Private Shared Function ReadResizedArchiveImage(path As String, width As Integer, height As Integer) As Image
+        If String.IsNullOrEmpty(path) OrElse Not IO.File.Exists(path) Then Return Nothing
+        Using stream As New IO.MemoryStream(IO.File.ReadAllBytes(path)), source = Image.FromStream(stream)
+            Dim scale = Math.Min(width / source.Width, height / source.Height)
+            Dim result As New Bitmap(Math.Max(1, CInt(source.Width * scale)), Math.Max(1, CInt(source.Height * scale)))
+            Using g = Graphics.FromImage(result)
+                g.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
+                g.DrawImage(source, 0, 0, result.Width, result.Height)
+            End Using
+            Return result
+        End Using
+    End Function
 End Class
