@@ -38,7 +38,7 @@ Partial Public Class FrmShiftAnalysis
         ' A blank caption falls back to the Arabic caption for the field name.
         AddAllDetailsRow(dt, "Header", columns.Select(Function(col) If(col.Caption.Trim() <> "", col.Caption, GetArabicCaption(col.FieldName))).ToList())
         For Each dr As DataRow In gridData.Rows
-            Dim rowValues As List(Of String) = Enumerable.Range(0, columns.Count).Select(Function(col) GetGridRowValue(info.View, dr, columns(col))).ToList()
+            Dim rowValues As List(Of String) = Enumerable.Range(0, columns.Count).Select(Function(col) CellText(dr, "C" & col)).ToList()
             AddAllDetailsRow(dt, "Data", rowValues)
         Next
         Dim totals As List(Of String) = GetGridSectionTotals(info.View, columns)
@@ -55,7 +55,7 @@ Partial Public Class FrmShiftAnalysis
         If itemsTable.Rows.Count = 0 Then Exit Sub
         AddAllDetailsRow(dt, "Header", New List(Of String) From {"رقم المستند", "نوع المستند", "المستخدم", "اسم الحساب", "الصنف", "الوحدة", "الكمية", "السعر", "الإجمالي", "ملاحظات"})
         For Each dr As DataRow In itemsTable.Rows
-            AddAllDetailsRow(dt, "Data", Enumerable.Range(0, 10).Select(Function(c) TelvaBex.StrNPrint(dr("C" & c))).ToList())
+            AddAllDetailsRow(dt, "Data", Enumerable.Range(0, 10).Select(Function(c) CellText(dr, "C" & c)).ToList())
         Next
         Dim totalsValues As New List(Of String) From {"", "", "", "", "", "", "", "", "", ""}
         ' Sums the raw "__Legacy_C6" value rather than the printed C6 text, which is already
@@ -131,7 +131,7 @@ Partial Public Class FrmShiftAnalysis
         For Each dr As DataRow In gridData.Rows
             ' Capped at eighteen so no values are read for columns AddDesignedReportRow would
             ' discard anyway.
-            AddDesignedReportRow(dt, info.Title, "Data", Enumerable.Range(0, Math.Min(columns.Count, 18)).Select(Function(col) GetGridRowValue(info.View, dr, columns(col))).ToList())
+            AddDesignedReportRow(dt, info.Title, "Data", Enumerable.Range(0, Math.Min(columns.Count, 18)).Select(Function(col) CellText(dr, "C" & col)).ToList())
         Next
         Dim totals As List(Of String) = GetGridSectionTotals(info.View, columns)
         If totals.Any(Function(value) value.Trim() <> "") Then AddDesignedReportRow(dt, info.Title, "Total", totals)
@@ -146,7 +146,7 @@ Partial Public Class FrmShiftAnalysis
         Dim sectionTitle As String = info.Title & " - تفاصيل الأصناف"
         AddDesignedReportRow(dt, sectionTitle, "Header", headerValues)
         For Each dr As DataRow In fatoraDetailsTable.Rows
-            AddDesignedReportRow(dt, sectionTitle, "Data", Enumerable.Range(0, 10).Select(Function(c) TelvaBex.StrNPrint(dr("C" & c))).ToList())
+            AddDesignedReportRow(dt, sectionTitle, "Data", Enumerable.Range(0, 10).Select(Function(c) CellText(dr, "C" & c)).ToList())
         Next
         Dim totalsValues As New List(Of String)
         For i As Integer = 0 To 9

@@ -148,8 +148,8 @@ Partial Public Class FrmSmartImport
         ' copy. It always replans from the plan passed in, not from the plan the dialog returns.
         Dim source = plan
         Using dlg As New FrmSmartImportMapping(source, _engine.Profile)
-            ' The Boolean argument is ignored; every replan starts from the source plan.
-            dlg.Replan = Function(ignore As Boolean) _engine.ReplanWithMerges(source)
+            ' Every replan starts from the source plan, with the header switch the dialog passes.
+            dlg.Replan = Function(firstRowIsHeader As Boolean) _engine.Replan(source, firstRowIsHeader)
             dlg.DataRows = Function(candidate As SilaImportLoadPlan) _engine.DataRowIndexes(candidate)
             If dlg.ShowDialog(Me) <> DialogResult.OK Then Return False
             plan = dlg.Plan
