@@ -22,4 +22,22 @@ Partial Public Class FrmQaidHaraka
         If target Is Nothing OrElse target.IsDisposed Then Return
         target.BtnSearch.PerformClick()
     End Sub
+
+    ''' <summary>
+    ''' Recomputes the stored balance of every account in the movement shown, then searches again
+    ''' so the report reads the fresh balances.
+    ''' </summary>
+    Private Sub BtnRefreshTreeMelsavel_Click(sender As Object, e As EventArgs) Handles BtnRefreshTreeMelsavel.Click
+        Dim shown = TryCast(GridControl1.DataSource, DataTable)
+        If shown Is Nothing OrElse Not shown.Columns.Contains("TreeID") Then Exit Sub
+        Try
+            For Each account In shown.AsEnumerable().Select(Function(row) CLng(OBJ.ToDec(row("TreeID"), Nothing))).Distinct().ToList()
+                RefreshAccountOneFormula(account, OBJ.SQLconn.ConnectionString)
+            Next
+        Catch ex As Exception
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر تحديث رصيد الحسابات.", ex, "FrmQaidHaraka.BtnRefreshTreeMelsavel_Click", Me, ex.Message, MessageBoxIcon.Hand, "")
+            Exit Sub
+        End Try
+        BtnSearch.PerformClick()
+    End Sub
 End Class
