@@ -29,9 +29,7 @@ Partial Public Class FrmItemJardMemo
         Dim activeSheet As Long = CLng(OBJ.ToDec(SheetID.Text, Nothing))
         Dim activeStore As Long = CLng(OBJ.ToDec(StoreID.Text, Nothing))
         Dim latestAsk As Long = Await Task.Run(Function()
-                                                   Return ItemJardMemo.LatestAskForSheet(Workspace,
-                                                                                         activeSheet,
-                                                                                         activeStore, 0)
+                                                   Return SilaItemJardMemoService.FindLatestDraft(activeSheet, activeStore)
                                                End Function)
         ' The form can be closed while the lookup runs on a background thread; returning here
         ' avoids touching disposed controls after the await.
@@ -152,13 +150,7 @@ Partial Public Class FrmItemJardMemo
             End If
             ' The typed memo number is resolved to a row id within the active sheet only. A result
             ' of zero or less means no such memo exists there.
-            Dim foundRow As Long = Await Task.Run(Function()
-                                                      Dim query As New RowQuery(Workspace) With {
-                                                          .SheetID = activeSheet,
-                                                          .SortAccurate = True
-                                                      }
-                                                      Return query.FindRowByRowNo(typedNo)
-                                                  End Function)
+            Dim foundRow As Long = Await Task.Run(Function() SilaItemJardMemoService.FindSessionInBookForScreen(activeSheet, typedNo))
             ' The form may have closed during the background search, so stop before updating
             ' status or opening a memo.
             If Me.IsDisposed Then

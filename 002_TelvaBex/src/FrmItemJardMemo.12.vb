@@ -60,7 +60,7 @@ Partial Public Class FrmItemJardMemo
             Dim targetSessionID As Long
             If currentSessionID = 0 Then
                 NewWorkspacePreviousSessionID = 0
-                targetSessionID = Await Task.Run(Function() FindSessionFromEmptyWorkspace(moveNext))
+                targetSessionID = Await Task.Run(Function() If(moveNext, SilaItemJardMemoService.FindFirstSession(currentSheetID), SilaItemJardMemoService.FindLatestSession(currentSheetID, 0)))
             Else
                 targetSessionID = Await Task.Run(Function() SilaItemJardMemoService.FindAdjacentSession(currentSessionID, moveNext))
             End If

@@ -36,7 +36,10 @@ Partial Public Class FrmItemJardMemo
             Dim memoSessionId As Long = CLng(OBJ.ToDec(SessionID.Text, Nothing))
             Dim itemId As Long = CType(Dec(row, "ItemID"), Long)
             Dim itemName As String = Convert.ToString(row("ItemName")).Trim()
-            Dim t = Task.Run(Function() ItemJard.DeleteCountLine(memoSessionId, lineId))
+            Dim t = Task.Run(Function()
+                                 SilaItemJardMemoService.DeleteLine(memoSessionId, lineId)
+                                 Return SilaItemJardMemoService.LoadItemRowsForSession(memoSessionId, {itemId})
+                             End Function)
             Dim refreshedRows As DataTable = Await t
             ' The form may have been closed while the delete ran; controls must not be touched
             ' after that.
@@ -93,7 +96,7 @@ Partial Public Class FrmItemJardMemo
                 .TreeCostName = TreeCostName.Text.Trim()
             }
             Dim connStr As String = TelvaBexModule.OBJ.SQLconn.ConnectionString
-            Dim companyData = Await Task.Run(Function() ItemJard.GetCompanyData(connStr))
+            Dim companyData = Await Task.Run(Function() VelratoBranchInfoProvider.ReadInfoCaptured(0, connStr))
             ' With no company row, the header is printed without company details.
             If companyData IsNot Nothing AndAlso companyData.Rows.Count > 0 Then
                 VelratoMarbleReportBrand.ApplyCompanyInfo(header, companyData.Rows(0))

@@ -173,7 +173,7 @@ Partial Public Class FrmItemJardMemo
             ' BeginInvoke lets the warning appear after the current load step finishes instead of
             ' blocking it. If the call fails, for example because the window handle does not exist
             ' yet, the notice is dropped and loading carries on.
-            BeginInvoke(Sub() SilaActionForm.Warn("أنت تعمل في دفتر مذكرة جرد لفرع آخر (" & VelratoBranchScope.BookBranchLabel(sheetBranchId, Nothing) & ")."))
+            BeginInvoke(Sub() XtraMessageBox.Show(Me, "أنت تعمل في دفتر مذكرة جرد لفرع آخر (" & VelratoBranchScope.BookBranchLabel(sheetBranchId, Nothing) & ").", "دفتر فرع آخر", MessageBoxButtons.OK, MessageBoxIcon.Warning))
         Catch
         End Try
     End Sub

@@ -107,7 +107,7 @@ Partial Public NotInheritable Class SilaWebPrints
            Not SilaScopedAccountBalance.IsWebStatementCurrent(captured) Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
         Using scope As New PrintIdentityScope(cs, userNo)
             scope.User.SessionID = session
-            Dim body = OnSta(Function() RenderCapturedStatementForCurrentThread(captured))
+            Dim body = OnSta(Function() RenderNativeStatement(cs, scope.User, captured, "تقرير كـشـف حسـاب"))
             ' Checked again after rendering. If the statement stopped being current meanwhile,
             ' the rendered bytes are discarded.
             If Not SilaScopedAccountBalance.IsWebStatementCurrent(captured) Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")

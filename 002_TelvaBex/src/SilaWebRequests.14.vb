@@ -34,7 +34,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ResolveHeaderRef(c, tx, request, body, offline, "account_ref")
         ResolveHeaderRef(c, tx, request, body, offline, "party_ref")
         Dim updateBankLine As Action(Of JObject, String) =
-            If(offline Is Nothing, Nothing, Sub(jl, jp) StampBankReference(c, tx, user, jl, jp, kind = 1))
+            If(offline Is Nothing, Nothing, Sub(jl, jp) ResolveLineItemRef(c, tx, request, jl, offline, jp))
         Dim hotelSheet As DataRow = HotelSheetOf(c, tx, user, body, kind)
         Dim stay As HotelStay = Nothing
         If hotelSheet IsNot Nothing Then

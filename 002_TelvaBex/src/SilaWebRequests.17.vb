@@ -28,10 +28,9 @@ Partial Public NotInheritable Class SilaWebRequests
                                             user As WebUser, t As DocTarget)
         Dim prog = ProgRow(c, tx, user)
         Dim currId As Long = CLng(NumberOf(prog, "CurrID"))
-        Dim qaid As QaidNoDTO = Nothing
+        Dim qaid As SilaMarbleAccrualResult = Nothing
         RunAsWebUser(c, tx, user, user.ConnectionString, Sub()
-                                                             qaid = SilaInvoiceEntryService.AccrueMarbleForProgress(c, tx, user.UserNo, currId, t.Header, t.SheetID,
-                                                                                             t.DocumentID, False, False, Nothing)
+                                                             qaid = VelratoManufacturingWebPosting.SyncMarbleAccrual(c, tx, t.DocumentID, t.SheetID, user.UserNo, currId)
                                                          End Sub, "WEB_MARBLE_REJECTED")
         ' Desktop accrual numbering runs only inside a batch approval, and only when the accrual
         ' actually produced an entry.

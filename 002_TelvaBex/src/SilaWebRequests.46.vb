@@ -66,7 +66,7 @@ Partial Public NotInheritable Class SilaWebRequests
     End Function
 
     Private Shared Sub BranchDocDeleteManufacturing(ByVal c As SqlConnection, ByVal tx As SqlTransaction, ByVal user As WebUser, ByVal t As DocTarget, ByVal connectionString As String)
-        RunAsWebUser(c, tx, user, If(connectionString, c.ConnectionString), Sub() SilaManufacturingDocumentService.Delete(c, tx, t.SheetID, t.DocumentID, user.UserNo, FinancialTxnRightsOf(user), "desktop.branch"), "WEB_MANUFACTURING_REJECTED")
+        RunAsWebUser(c, tx, user, If(connectionString, c.ConnectionString), Sub() VelratoManufacturingWebPosting.Delete(c, tx, t.DocumentID, t.SheetID, user.UserNo, VelratoManufacturingWebPosting.DocumentSnapshot(c, tx, t.DocumentID, t.SheetID), Nothing), "WEB_MANUFACTURING_REJECTED")
     End Sub
 
     ''' <summary>

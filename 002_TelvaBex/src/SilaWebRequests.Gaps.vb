@@ -18,4 +18,13 @@ Partial Public NotInheritable Class SilaWebRequests
         Return New DocDims With {.BranchID = dims.BranchID, .ProjectID = dims.ProjectID,
             .ProjectItemID = dims.ProjectItemID, .BudgetAck = dims.BudgetAck}
     End Function
+
+    ' The unit's shelf price in the document currency. UnitSar is already per unit; another
+    ' currency is converted through the item rate like the class prices.
+    Private Shared Function ShelfPriceOf(cat As DataRow, currencyId As Integer, rate As Decimal) As Decimal?
+        If IsDBNull(cat("UnitSar")) Then Return Nothing
+        Dim shelf = CDec(cat("UnitSar"))
+        If Not IsDBNull(cat("ItemCurrID")) AndAlso CLng(cat("ItemCurrID")) = currencyId Then Return shelf
+        Return RoundAway(shelf * ScreenItemRate(CDec(cat("ItemCurrRate"))) / rate, 6)
+    End Function
 End Class

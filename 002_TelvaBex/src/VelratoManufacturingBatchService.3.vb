@@ -32,11 +32,11 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
             ' The total adds line costs after rounding, so it equals the sum of the rounded lines.
             materialTotal += Money(lineCost)
         Next
-        ' Every contribution must belong to an output of this batch and name a positive source,
-        ' table and base quantity.
+        ' Every contribution must belong to an output of this batch and name a positive raw line
+        ' and base quantity.
         If contributionList.Any(Function(part) Not validOutputIds.Contains(part.OutputLineID) OrElse
-                                part.SourceIDNumber <= 0 OrElse part.SourceTableID <= 0 OrElse
-                                part.BaseQuantity <= 0D) Then
+                                part.RawLineID <= 0 OrElse
+                                part.ActualBaseQuantity <= 0D) Then
             Throw New InvalidOperationException("تغيرت خامات أحد المنتجات؛ أعد قراءة المذكرة قبل اعتمادها.")
         End If
         ' Only positive IDs must be unique; any number of contributions may have an ID of zero or
@@ -50,7 +50,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
             Dim templateMaterialKmia = sourceKmia
             ' Across all products, the quantity taken from one source cannot exceed what was
             ' drawn: drawn 10 with parts 6 and 5 fails.
-            If contributionList.Where(Function(part) part.SourceIDNumber = sourceKmia.Key).Sum(Function(part) part.ActualBaseQuantity) > templateMaterialKmia.Value Then Throw New InvalidOperationException("كمية خامة من القالب تتجاوز الكمية المستهلكة؛ راجع خامات المذكرة.")
+            If contributionList.Where(Function(part) part.RawLineID = sourceKmia.Key).Sum(Function(part) part.ActualBaseQuantity) > templateMaterialKmia.Value Then Throw New InvalidOperationException("كمية خامة من القالب تتجاوز الكمية المستهلكة؛ راجع خامات المذكرة.")
         Next
         Dim result = PreviewJointCosts(outputList, estimatedPrices, materialTotal, totalExpenses)
         For Each part In contributionList

@@ -123,7 +123,7 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Function DeleteManufacturing(c As SqlConnection, tx As SqlTransaction, user As WebUser, body As JObject) As Outcome
         Allow(body, "", ActionFields)
         Dim target As DocTarget = LoadManufacturingTarget(c, tx, user, body, "delete")
-        RunAsWebUser(c, tx, user, user.ConnectionString, Sub() VelratoManufacturingInvoicePosting.DeleteInvoice(c, tx, target.SheetID, target.DocumentID, CInt(user.UserNo)), "WEB_MANUFACTURING_REJECTED")
+        RunAsWebUser(c, tx, user, user.ConnectionString, Sub() VelratoManufacturingWebPosting.Delete(c, tx, target.DocumentID, target.SheetID, user.UserNo, VelratoManufacturingWebPosting.DocumentSnapshot(c, tx, target.DocumentID, target.SheetID), Nothing), "WEB_MANUFACTURING_REJECTED")
         Return New Outcome() With {.SheetID = target.SheetID, .DocumentID = target.DocumentID, .DocumentNo = target.DocumentNo, .QaidID = target.QaidID, .Posted = True}
     End Function
 
