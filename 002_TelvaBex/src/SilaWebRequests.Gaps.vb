@@ -1,3 +1,5 @@
+Imports System.Data.SqlClient
+
 Partial Public NotInheritable Class SilaWebRequests
     Partial Friend NotInheritable Class WebUser
         ' The request being executed for this user; set by ExecuteClassified.
@@ -27,4 +29,33 @@ Partial Public NotInheritable Class SilaWebRequests
         If Not IsDBNull(cat("ItemCurrID")) AndAlso CLng(cat("ItemCurrID")) = currencyId Then Return shelf
         Return RoundAway(shelf * ScreenItemRate(CDec(cat("ItemCurrRate"))) / rate, 6)
     End Function
+
+    ' Added barcodes go on the item's default unit, as at creation; an empty default barcode is
+    ' then filled.
+    Private Shared Sub SaveItemBarcodes(c As SqlConnection, tx As SqlTransaction, itemId As Long, barcodes As List(Of String))
+        If barcodes.Count = 0 Then Return
+        Dim unitId = VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) UnitID FROM dbo.TblUnity WHERE ItemID=@i AND UnitDefult=1 ORDER BY UnitID", "@i", itemId)
+        If unitId Is Nothing Then Throw New SilaWebRejection("WEB_ITEM_DEFAULT_UNIT_MISSING", "add_barcodes")
+        For Each barcode In barcodes
+            VelratoStoreRepository.Exec(c, tx, "INSERT INTO dbo.TblBarcode(ItemID,BarcodeUnitID,ItemBarcode) VALUES(@i,@u,@b)", "@i", itemId, "@u", unitId, "@b", barcode)
+        Next
+        FillDefaultBarcode(c, tx, itemId)
+    End Sub
+
+    ' Renames the default unit when a name is given, then adds the extra units with their barcodes.
+    Private Shared Sub SaveItemUnits(c As SqlConnection, tx As SqlTransaction, itemId As Long, defaultName As String, units As List(Of VelratoItemUnitRequest))
+        If defaultName <> "" Then VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblUnity SET UnitName=@n WHERE ItemID=@i AND UnitDefult=1", "@n", defaultName, "@i", itemId)
+        For Each unit In units
+            Dim unitId = VelratoStoreRepository.Scalar(c, tx, "INSERT INTO dbo.TblUnity(ItemID,UnitName,UnitKmia,UnitSar,UnitDefult) VALUES(@i,@n,@k,@s,0); SELECT CONVERT(bigint,SCOPE_IDENTITY())",
+                "@i", itemId, "@n", unit.UnitName, "@k", unit.UnitKmia, "@s", Math.Round(Math.Max(0D, unit.UnitSar), 3))
+            If unit.Barcode <> "" Then VelratoStoreRepository.Exec(c, tx, "INSERT INTO dbo.TblBarcode(ItemID,BarcodeUnitID,ItemBarcode) VALUES(@i,@u,@b)", "@i", itemId, "@u", unitId, "@b", unit.Barcode)
+        Next
+    End Sub
+
+    ' The default unit follows the item card: its name and its price (ItemSar, price1) are
+    ' rewritten inside the item save when either changed.
+    Private Shared Sub ApplyItemUnitDefaults(c As SqlConnection, tx As SqlTransaction, itemId As Long, unitName As String, changed As Boolean)
+        If Not changed Then Return
+        VelratoStoreRepository.Exec(c, tx, "UPDATE u SET UnitName=@n,UnitSar=ISNULL(i.ItemSar,0) FROM dbo.TblUnity u JOIN dbo.TblItem i ON i.ItemID=u.ItemID WHERE u.ItemID=@i AND u.UnitDefult=1", "@n", unitName, "@i", itemId)
+    End Sub
 End Class
