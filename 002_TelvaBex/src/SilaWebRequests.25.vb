@@ -271,7 +271,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' The close runs on a thread-pool thread and this thread blocks until it returns.
             ' Values in this class's ThreadStatic fields are per-thread, so whatever this thread
             ' holds in them is not seen on that thread.
-            result = Task.Run(Function() SilaShiftService.CloseSpecificShiftNoUiByRows(shiftId, accountTable, ShiftStatus.ManualClosed, closeNote, Nothing, "")).GetAwaiter().GetResult()
+            result = Task.Run(Function() SilaShiftService.CloseShiftByAccountsAsync(shiftId, accountTable, closeNote)).GetAwaiter().GetResult()
         End Using
         Select Case result.Outcome
             ' Already closed counts as success only if the shift is closed with EditUser equal to

@@ -195,12 +195,9 @@ Partial Public NotInheritable Class SilaWebRequests
             Dim closeTable As DataTable = closeRows
             Dim closeSheetId As Long = journalSheetId
             Dim closeNumbers As Dictionary(Of String, String) = If(journalNos.Count > 0, journalNos, Nothing)
-            ' The reference is set inside the task, on the thread that runs CloseShift, not on the
-            ' caller's thread. The caller blocks until the task finishes.
-            closeResult = Task.Run(Function()
-                                       Q.BranchShiftCloseReference = closeReference
-                                       Return SilaShiftService.CloseShift(closeShiftId, closeTable, closeSheetId, closeNumbers)
-                                   End Function).GetAwaiter().GetResult()
+            ' The reference goes with the close as its note. The caller blocks until the task
+            ' finishes.
+            closeResult = Task.Run(Function() SilaShiftService.CloseShiftByAccountsAsync(closeShiftId, closeTable, closeReference, closeSheetId, closeNumbers)).GetAwaiter().GetResult()
         End Using
         Select Case closeResult.Outcome
             Case SilaShiftCloseOutcome.Succeeded

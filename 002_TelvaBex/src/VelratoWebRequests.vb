@@ -41,13 +41,15 @@ Partial Public NotInheritable Class SilaWebRequests
         ' The permission is checked before anything is read or saved.
         If Not CountApproveAllowed(user.Subject) Then Return New SilaWebRejection("WEB_PERMISSION_DENIED", "kind")
         Dim saved As SilaItemJardMemoSaveResult = Nothing
-        ' The printed number is read on the caller's transaction before switching to the web user.
-        Dim sheetNumber As String = CountPrintedNumber(c, tx, sessionId)?.Item2
+        ' The printed number is read on the caller's transaction before switching to the web user,
+        ' and carried into the approval's numbering.
+        Dim printed As Tuple(Of Long, String) = CountPrintedNumber(c, tx, sessionId)
         Try
             ' Only rejections carrying BatchCountRejectedCode are turned into a return value. Any
             ' other exception propagates to the caller.
             RunAsWebUser(c, tx, user, connectionString, Sub()
-                                                            saved = New VelratoItemJardMemoSave().Save(sessionId, False, True, sheetNumber, approvedAt, allowUncounted)
+                                                            If printed IsNot Nothing Then VelratoDocumentNumbering.Carry(printed.Item1, printed.Item2)
+                                                            saved = SilaItemJardMemoService.ApproveSession(sessionId, 0, True, approvedAt, allowUncounted)
                                                         End Sub, BatchCountRejectedCode)
         Catch rejection As SilaWebRejection When rejection.Code = BatchCountRejectedCode
             Return rejection
