@@ -66,7 +66,15 @@ Partial Public NotInheritable Class SilaWebRequests
         End If
 
         Dim changed = False
-        RunAsWebUser(c, tx, user, connectionString, Sub() changed = SilaOfflineReminderData.RunWebAction(action, reminderId, minutes), "WEB_REMINDER_UNAVAILABLE")
+        RunAsWebUser(c, tx, user, connectionString,
+                    Sub()
+                        Dim item = SilaReminderService.ReadPersonalItem(connectionString, reminderId)
+                        Select Case action
+                            Case "read" : changed = SilaReminderService.MarkRead(connectionString, item)
+                            Case "snooze" : SilaReminderService.Snooze(connectionString, item, minutes) : changed = True
+                            Case Else : changed = SilaReminderService.Dismiss(connectionString, item)
+                        End Select
+                    End Sub, "WEB_REMINDER_UNAVAILABLE")
         ' A call that changed nothing gives the same code as one that failed.
         If Not changed Then Throw New SilaWebRejection("WEB_REMINDER_UNAVAILABLE", "reminder_id")
 
@@ -92,11 +100,14 @@ Partial Public NotInheritable Class SilaWebRequests
 
         RunAsWebUser(c, tx, user, connectionString,
                     Sub()
+                        ' The activity is saved against the version just read, as on the desktop.
+                        Dim crm = SilaCrmDesktop.CreateService()
+                        Dim version = CType(crm.Read("Activity", activityId)("RowVersion"), Byte())
                         If action = "done" Then
-                            SilaOfflineCrmData.RunWebDone(activityId, result)
+                            crm.Save("Activity", activityId, version, New Dictionary(Of String, Object) From {{"Status", "Done"}, {"Result", result}})
                         Else
-                            ' The due time is passed as UTC text with no offset.
-                            SilaOfflineCrmData.RunWebPostpone(activityId, due.ToString("yyyy-MM-dd HH:mm:ss"), reason)
+                            ' The due time is stored in UTC.
+                            crm.Save("Activity", activityId, version, New Dictionary(Of String, Object) From {{"DueDate", due}, {"ChangeReason", reason}})
                         End If
                     End Sub, "WEB_CRM_UNAVAILABLE")
         Return New Outcome With {.State = "done", .DocumentID = activityId, .NoSideEffects = True}
@@ -133,12 +144,9 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim session = 0L
         RunAsWebUser(c, tx, user, connectionString,
                     Sub()
-                        ' Match the desktop/web batch creation current document
-                        ' fields without depending on screen globals.
-                        SilaInvoiceTypes.LoadTypeSettings(sheetId, user.UserNo)
-                        SilaInvoiceTypes.ApplyCurrent(0, store)
-                        SilaInvoiceTypes.CurrentFatoraTreeCostID = cost
-                        session = CreateMemo(sheetId, store, note, SilaItemJardMemoDocumentSource.WebRequest).SessionID
+                        ' The sheet, store and cost center go to the memo directly, without
+                        ' depending on screen globals.
+                        session = SilaItemJardMemoService.CreateSession(sheetId, store, cost, 0, note)
                     End Sub, BatchCountRejectedCode)
         Return New Outcome With {.SheetID = sheetId, .DocumentID = session, .State = "done", .HistoryText = "فتح مذكرة جرد من سيلا ويب", .HistoryDocumentID = 0L}
 

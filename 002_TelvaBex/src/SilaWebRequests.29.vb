@@ -238,7 +238,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If family = "crmactivity" Then
             Dim label As String = ""
             RunAsWebUser(c, tx, user, user.ConnectionString,
-                Sub() label = CrmTicketLabel(user.ConnectionString, documentId),
+                Sub() label = CStr(SilaCrmDesktop.CreateService().Read("Activity", documentId)("Name")),
                 "WEB_CRM_UNAVAILABLE")
             record.ArchiveType = SilaCrmDesktop.ArchiveType("Activity")
             record.ArchiveID = documentId

@@ -410,7 +410,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Throw New SilaWebRejection("WEB_DATE_INVALID", "due_utc")
         End If
         ' When promised_date is omitted, promisedDateValue keeps its default Date value and is
-        ' still passed to InsertActivity. When given, it must be yyyy-MM-dd within a day ago to
+        ' not stored. When given, it must be yyyy-MM-dd within a day ago to
         ' two years ahead of the local date.
         Dim promisedText As String = Text(body, "promised_date", 10, "promised_date")
         Dim promisedDateValue As Date
@@ -425,8 +425,13 @@ Partial Public NotInheritable Class SilaWebRequests
             ' The crm permission is demanded inside RunAsWebUser, and newID is set from within the
             ' closure.
             Demand(user, "crm", "kind")
-            newID = CrmSheet.InsertActivity(partyID, ownerUser, activityTypeID, nameText, notesText,
-                dueLocal, priorityText, -1D, user.UserNo, dealID, caseID, promisedDateValue)
+            ' The activity joins the owner's team; a given promised date is stored on the party.
+            Dim values As New Dictionary(Of String, Object) From {{"PartyId", partyID}, {"Name", nameText}, {"ActivityTypeId", activityTypeID}, {"DueDate", dueLocal}, {"Status", "Open"}, {"Priority", priorityText}, {"OwnerUser", ownerUser}, {"TeamId", SilaCrmService.ReadAccess(c, tx, ownerUser).TeamId}}
+            If notesText <> "" Then values("Notes") = notesText
+            If dealID > 0 Then values("DealId") = dealID
+            If caseID > 0 Then values("CaseId") = caseID
+            newID = CInt(SilaCrmDesktop.CreateService().Save("Activity", 0, Nothing, values))
+            If promisedText <> "" AndAlso SilaCrmService.VisitsSchemaCached(c, tx) Then VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblCrmParty SET PromisedPayDate=@d WHERE ID=@id", "@d", promisedDateValue, "@id", partyID)
         End Sub, "WEB_CRM_UNAVAILABLE")
         Return New Outcome() With {.State = "done", .DocumentID = newID, .NoSideEffects = True}
     End Function

@@ -71,7 +71,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 command.Parameters.Add("@den", SqlDbType.Bit).Value = deniedValue
                 command.Parameters.Add("@cs", SqlDbType.NVarChar, 4000).Value = connectionString
                 command.Parameters.Add("@ok", SqlDbType.Bit).Direction = ParameterDirection.Output
-                Runner.Exec(command)
+                command.ExecuteNonQuery()
             End Using
         End Sub, "WEB_CRM_UNAVAILABLE")
         Return New Outcome With {.State = "done", .DocumentID = activityID, .NoSideEffects = True}

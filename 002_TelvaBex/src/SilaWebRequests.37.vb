@@ -33,7 +33,7 @@ Partial Public NotInheritable Class SilaWebRequests
         End If
         Dim note As String = Text(body, "note", 500, "note")
         Dim sessionId As Long = 0
-        RunAsWebUser(c, tx, user, connectionString, Sub() sessionId = FatoraCountHoldCreate(sheetId, storeId, treeCostId, user.KhazenaID, note, user.NID, user.UnitID, 0, 1), BatchCountRejectedCode)
+        RunAsWebUser(c, tx, user, connectionString, Sub() sessionId = SilaItemJardMemoService.CreateSession(sheetId, storeId, treeCostId, 0, note), BatchCountRejectedCode)
         Return New Outcome With {.SheetID = sheetId, .DocumentID = sessionId, .State = "done", .NoSideEffects = True}
     End Function
 
@@ -282,9 +282,9 @@ Partial Public NotInheritable Class SilaWebRequests
             End If
             Dim expectedBookQuantity As Decimal = If(stockValue Is Nothing OrElse IsDBNull(stockValue), 0D, Convert.ToDecimal(stockValue, CultureInfo.InvariantCulture))
             Dim request1 As New SilaItemJardPostRequest With {.SheetID = sheetId, .SheetName = sheetName, .TblNoName = tblNoName, .StoreID = storeId, .TreeCostID = treeCostId, .ItemID = itemId, .ItemName = Convert.ToString(itemRow.Rows(0)("ItemName"), CultureInfo.InvariantCulture), .UnitID = unitId, .UnitFactor = Convert.ToDecimal(itemRow.Rows(0)("UnitKmia"), CultureInfo.InvariantCulture), .PhysicalQuantity = physicalQuantity, .ExpectedBookQuantity = expectedBookQuantity, .ShiftID = 0L, .BaseItemCost = Convert.ToDecimal(itemRow.Rows(0)("ItemCost"), CultureInfo.InvariantCulture), .SlahiaDate = expiryDate, .CountDate = countDate}
-            Dim parsed As BatchPreparedCount = Nothing
+            Dim parsed As SilaItemJardPostResult = Nothing
             Dim changed As Boolean = False
-            RunAsWebUser(c, tx, user, connectionString, Sub() parsed = SilaItemJardApplication.PrepareBatchCount(request1), BatchCountRejectedCode)
+            RunAsWebUser(c, tx, user, connectionString, Sub() parsed = SilaItemJardPostingService.Post(c, tx, request1, suppliedBranchBook, changed), BatchCountRejectedCode)
             ' The journal is refreshed only when the count produced one.
             If parsed IsNot Nothing AndAlso parsed.QaidID > 0 Then
                 SilaInventoryAtomicOperations.RefreshJournal(parsed.QaidID, c, tx)
