@@ -45,7 +45,7 @@ Partial Public NotInheritable Class SilaWebPrints
                     Sub(connection, transaction)
                         ' Compound classification is checked inside the loader's own connection
                         ' and transaction, alongside the data it loads.
-                        Call SilaDocumentClassification.VerifyCompound(connection, transaction, sheet, document, user.Prog, Function(key) user.Web.Can(key))
+                        Call VerifyCompound(connection, transaction, sheet, document, user.Prog, Function(key) user.Web.Can(key))
                     End Sub)
                     Return ExportPdf(report)
                 End Using

@@ -250,14 +250,7 @@ Partial Public NotInheritable Class SilaWebPrints
             ' An omitted session arrives as Guid.Empty.
             identity.User.SessionID = session
             Dim authorityHash = CaptureFinancialAuthority(identity.ConnectionString, identity.User),
-                result = OnSta(Function()
-                                   Using c = New SqlConnection(PrintConnectionString(identity.ConnectionString))
-                                       c.Open()
-                                       BindPrintSession(c, identity.User.SessionID)
-                                       Dim r = CustomerMessagingCenter.RenderStatement(c, identity.User, accountId, fromDate, toDate), facts = CustomerMessagingCenter.StatementReportFacts(accountId, fromDate, toDate)
-                                       Return New XtraReportBuilder(r.Report, "Pdf", user:=identity.User, facts:=facts, reportPrinterProfile:=r.PrinterProfile, schemaVersion:=r.SchemaVersion).Build().SaveBytes().ToArray()
-                                   End Using
-                               End Function)
+                result = OnSta(Function() RenderStatement(identity.ConnectionString, identity.User, accountId, fromDate, toDate))
             ' The authority is captured again after rendering. If it changed, the rendered PDF is
             ' discarded and access is denied.
             If CaptureFinancialAuthority(identity.ConnectionString, identity.User) <> authorityHash Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
@@ -280,10 +273,9 @@ Partial Public NotInheritable Class SilaWebPrints
             identity.User.SessionID = session
             Dim paper = "A4",
                 authorityHash = CaptureFinancialAuthority(identity.ConnectionString, identity.User),
-                result = OnSta(Function()
-                                   Dim r = CustomerMessagingCenter.RenderDocument(identity.ConnectionString, family, sheetId, documentId, afterMade:=beforeExport), f = CustomerMessagingCenter.DocumentReportFacts(identity.ConnectionString, family, sheetId, documentId, r.HasCash, r.HasQrImage)
-                                   Return New XtraReportBuilder(r.Report, "Pdf", user:=identity.User, facts:=f, reportPrinterProfile:=r.PrinterProfile, schemaVersion:=r.SchemaVersion).Build().SaveBytes().ToArray()
-                               End Function)
+                result = OnSta(Function() If(family = "invoice", RenderInvoice(identity.ConnectionString, identity.User, sheetId, documentId, paper, False, beforeExport),
+                                             If(family = "receipt", RenderReceipt(identity.ConnectionString, identity.User, sheetId, documentId, paper, beforeExport),
+                                                RenderAdditionalDocument(identity.ConnectionString, identity.User, family, sheetId, documentId))))
             ' The authority is captured again after rendering. A change discards the PDF and
             ' denies access.
             If CaptureFinancialAuthority(identity.ConnectionString, identity.User) <> authorityHash Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")

@@ -24,4 +24,16 @@ Partial Public NotInheritable Class SilaWebPrints
     Private Shared Function DocumentJson(cs As String, user As PrintUser, job As DataRow) As String
         Return ReportJson(LoadReport(cs, user, job))
     End Function
+
+    ' A financial voucher (compound entry) above the user's clearance is refused, read in the
+    ' loader's own transaction; with classification off, or no column, every voucher passes.
+    Private Shared Sub VerifyCompound(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, sheet As Long, document As Long,
+                                      prog As DataRow, canExecute As Func(Of String, Boolean))
+        If Not SilaDocumentClassification.IsEnabled(prog) Then Return
+        Dim level = VelratoStoreRepository.Scalar(c, tx, "IF COL_LENGTH(N'dbo.TblFinancialTxn',N'DocumentClassification') IS NULL SELECT 0 ELSE " &
+            "EXEC sys.sp_executesql N'SELECT ISNULL(MAX(DocumentClassification),0) FROM dbo.TblFinancialTxn WHERE DocumentType=@s AND FinancialTxnID=@d',N'@s bigint,@d bigint',@s=@s,@d=@d",
+            "@s", sheet, "@d", document)
+        If Not SilaDocumentClassification.CanRead(SilaDocumentClassification.Parse(level), SilaDocumentClassification.Clearance(canExecute), True) Then _
+            Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
+    End Sub
 End Class
