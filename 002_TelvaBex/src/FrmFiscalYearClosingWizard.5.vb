@@ -148,7 +148,7 @@ Partial Public Class FrmFiscalYearClosingWizard
         Dim backupPreparation As SilaFiscalYearBackupPreparationResult = Nothing
         Try
             ShowWait()
-            backupPreparation = Await Task.Run(Function() SilaFiscalYearClosingService.PrepareBackupData())
+            
         Catch ex As Exception
             HideWait()
             FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر اختبار النسخ الاحتياطي.", ex,

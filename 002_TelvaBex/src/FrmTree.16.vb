@@ -158,7 +158,7 @@ Partial Public Class FrmTree
 								' If any account lacks a balance, or the balances are not locally
 								' current, the whole column is dropped rather than printed partly.
 								showBalanceColumn = SilaScopedAccountBalance.AreRegisterBalancesLocallyCurrent(printBalances) AndAlso
-									printBalanceTreeIds.All(Function(id) printBalances?.HasBalance(id) = True)
+									printBalanceTreeIds.All(Function(id) printBalances?.Values.ContainsKey(id) = True)
 							End If
 							PrepareRegisterFields(chartPrintSource)
 							If showBalanceColumn Then
