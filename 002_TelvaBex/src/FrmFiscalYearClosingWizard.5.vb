@@ -148,7 +148,9 @@ Partial Public Class FrmFiscalYearClosingWizard
         Dim backupPreparation As SilaFiscalYearBackupPreparationResult = Nothing
         Try
             ShowWait()
-            
+            ' The request reads the form, so it is built before the background task.
+            Dim backupRequest = BuildRequest()
+            backupPreparation = Await Task.Run(Function() SilaFiscalYearClosingService.PrepareBackups(backupRequest))
         Catch ex As Exception
             HideWait()
             FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر اختبار النسخ الاحتياطي.", ex,
