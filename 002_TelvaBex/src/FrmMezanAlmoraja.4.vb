@@ -51,7 +51,7 @@ Partial Public Class FrmMezanAlmoraja
         UpdateActionState()
         ' The interval is one second. The timer is created but not started here.
         _sessionTimer = New Timer(components) With {.Interval = 1000}
-        AddHandler _sessionTimer.Tick, Sub() hxx()
+        AddHandler _sessionTimer.Tick, Sub() EnsureCurrentSession()
     End Sub
 
     Private Sub EnsureReportShell()
@@ -72,7 +72,7 @@ Partial Public Class FrmMezanAlmoraja
     End Function
 
     Private Sub WireGridEvents()
-        AddHandler GridView1.ColumnFilterChanged, AddressOf hxz
+        AddHandler GridView1.ColumnFilterChanged, AddressOf LeafFilterChanged
         AddHandler GridView1.CustomDrawGroupRow, Sub(sender, e)
                                                      If _snapshot IsNot Nothing Then
                                                          ' The key is formatted with the invariant culture so

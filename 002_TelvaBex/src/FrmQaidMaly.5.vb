@@ -57,6 +57,17 @@ Partial Public Class FrmQaidMaly
         End If
     End Sub
 
+    ' Runs after the queued messages: a stale request stops; a note that lost the focus gets it
+    ' again and is checked once more, up to three passes.
+    Private Sub QaidGridVerifyQaidNoteFocus(ByVal requestVersion As Integer, ByVal attempt As Integer)
+        If requestVersion <> QaidGridFocusRequestVersion OrElse IsDisposed OrElse QaidNote.ContainsFocus OrElse attempt >= 3 Then Return
+        QaidGridApplyQaidNoteFocus(requestVersion, False, False)
+        Try
+            Me.BeginInvoke(CType(Sub() QaidGridVerifyQaidNoteFocus(requestVersion, attempt + 1), MethodInvoker))
+        Catch
+        End Try
+    End Sub
+
     Private Sub QaidGridQueueQaidNoteFocus(ByVal forceFocus As Boolean)
         ' The version is bumped before the old pending focus is cleared. This voids every
         ' verification still queued from earlier requests.

@@ -63,6 +63,16 @@ Partial Public Class FrmSearchTree
         Return BuildAccountSql(Function() "SELECT COUNT(*) AS N FROM (" & BuildAccountGridBody(AccountNumberSearchText(id), False) & ") scoped")
     End Function
 
+    ' The account's number as search text. An account that no longer exists gets a word that
+    ' matches no account, so it is judged unavailable rather than matching everything.
+    Private Function AccountNumberSearchText(id As Long) As String
+        Using c As New SqlClient.SqlConnection(OBJ.SQLconn.ConnectionString)
+            c.Open()
+            Dim number = NormalizeSearchText(Convert.ToString(VelratoStoreRepository.Scalar(c, Nothing, "SELECT TreeNum FROM dbo.TblTree WHERE TreeID=@t", "@t", id)))
+            Return If(number = "", Guid.NewGuid().ToString("N"), number)
+        End Using
+    End Function
+
     Private Function IsAccountResultAvailable(id As Long) As Boolean
         ' The company check comes first. On a change that call clears the result and closes the
         ' form.
