@@ -204,7 +204,7 @@ Partial Public Class FrmTreeHaraka
 #Region "Print"
 
     Private Sub BarPrint_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs)
-        Dim executor = RunaManager.RegisterExecutor(Sub()
+        Dim executor = Task.Run(Sub()
                                                         ' The report form and the print link are built
                                                         ' inside Invoke so that they are created on the
                                                         ' form's UI thread.
@@ -230,7 +230,7 @@ Partial Public Class FrmTreeHaraka
                                                                    End Try
                                                                    FrmRe.ShowDialog()
                                                                End Sub)
-                                                    End Sub, Nothing, 1, 1, False)
+                                                    End Sub)
     End Sub
 
 

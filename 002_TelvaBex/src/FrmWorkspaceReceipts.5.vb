@@ -116,7 +116,6 @@ Partial Public Class FrmWorkspaceReceipts
         ' The lifetime token ties this load to the form, so closing it cancels the load.
         Await Me.MyWorkLoads.LoadAsync(
             Me._lifetimeCancellation.Token,
-            Function(token) SilaWorkspaceMyWorkDataService.LoadReceiptMyWorkAsync(documentTypes, hasDashboardContext, showSharedAmounts, token, kpiContext),
-            AddressOf BuildWorkspaceOperationError)
+            Function(token) SilaWorkspaceMyWorkDataService.LoadReceiptMyWorkAsync(documentTypes, hasDashboardContext, showSharedAmounts, token, kpiContext))
     End Sub
 End Class
