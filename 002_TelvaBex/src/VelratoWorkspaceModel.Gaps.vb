@@ -6,6 +6,9 @@ Partial Public NotInheritable Class VelratoWorkspaceModuleDefinition
 End Class
 
 Partial Public NotInheritable Class VelratoWorkspaceCommandDefinition
+    ''' <summary>The invoice type the command belongs to; 0 shows it for every type.</summary>
+    Public Property InvoiceTypeValue As Integer
+
     ''' <summary>True when the search text appears in the command's caption, shown caption or description, ignoring case.</summary>
     Public Function MatchesFilter(filterText As String) As Boolean
         Return ContainsText(filterText, Caption, DisplayCaption, Description)
