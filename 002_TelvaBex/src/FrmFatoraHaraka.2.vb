@@ -178,7 +178,7 @@ Partial Public Class FrmFatoraHaraka
             _reportFooterPresenter.Attach(colDocumentDateTime)
             Dim connectionString As String = TelvaBexModule.OBJ.SQLconn.ConnectionString
             Dim reportNumbers As VelratoNumberFormat.Snapshot = VelratoNumberFormat.Capture(connectionString)
-            _reportFooterPresenter.ConfigureCapturedNumbers(reportNumbers, Function() TelvaBexModule.Obj.LCID = 1033)
+            _reportFooterPresenter.ConfigureCapturedNumbers(reportNumbers, Function() reportNumbers.BelongsTo(TelvaBexModule.OBJ.SQLconn.ConnectionString))
             _reportNumberGrid = VelratoNumberDisplayHooks.AttachGridCaptured(
                 Me,
                 GridView1,

@@ -72,7 +72,7 @@ Partial Public Class FrmMakhzonHaraka
             Dim connectionString As String = TelvaBexModule.OBJ.SQLconn.ConnectionString
             ' Number settings are read once, from the connection in use at first setup.
             Dim numberInfo = VelratoNumberFormat.Capture(connectionString)
-            _reportFooterPresenter.ConfigureCapturedNumbers(numberInfo, Function() TelvaBexModule.OBJ.LprofileValue.ProgSettings.RwNumberFormat)
+            _reportFooterPresenter.ConfigureCapturedNumbers(numberInfo, Function() numberInfo.BelongsTo(TelvaBexModule.OBJ.SQLconn.ConnectionString))
             ' Column keys are matched case-sensitively. A column whose name differs only in case
             ' gets no number kind.
             _reportNumberGrid = VelratoNumberDisplayHooks.AttachGridCaptured(Me, GridView1, connectionString, Function() TelvaBexModule.OBJ.SQLconn.ConnectionString, New Dictionary(Of String, VelratoNumberKind)(StringComparer.Ordinal) From {
