@@ -148,7 +148,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim settings As SilaOrderWorkflowSettingsSnapshot = VelratoOrderWorkflowSettings.Read(c, tx)
         Dim targets As List(Of VelratoOrderTargetBook) =
           VelratoOrderDocumentFactory.TargetBooks(c, tx, produceKindCode, 0L, Nothing, "").
-            Where(Function(t) t.CanCreate).ToList()
+            Where(Function(t) Not OrderSheetSealedForUser(c, tx, user, t.SheetID)).ToList()
         ' With a configured production sheet, only that book is eligible. If it cannot be created,
         ' the request fails even without target_sheet_id.
         If settings.ProductionSheet > 0 Then

@@ -58,4 +58,11 @@ Partial Public NotInheritable Class SilaWebRequests
         If Not changed Then Return
         VelratoStoreRepository.Exec(c, tx, "UPDATE u SET UnitName=@n,UnitSar=ISNULL(i.ItemSar,0) FROM dbo.TblUnity u JOIN dbo.TblItem i ON i.ItemID=u.ItemID WHERE u.ItemID=@i AND u.UnitDefult=1", "@n", unitName, "@i", itemId)
     End Sub
+
+    ' A book is sealed for the web user when neither the user's group nor one of the user's role
+    ' groups holds it (the group rule of Sheet()).
+    Private Shared Function OrderSheetSealedForUser(c As SqlConnection, tx As SqlTransaction, user As WebUser, sheetId As Long) As Boolean
+        Return CountOf(c, tx, "SELECT COUNT(*) FROM dbo.TblGroupAndSheet g WHERE g.SheetID=@s AND g.GroupNo IN(SELECT u.GroupNo FROM dbo.TblUser u WHERE u.UserNo=@u AND ISNULL(u.GroupNo,0)>0 UNION SELECT r.GroupNo FROM dbo.TblUserSecurityRole r WHERE r.UserNo=@u)",
+                       "@s", sheetId, "@u", user.UserNo) = 0
+    End Function
 End Class

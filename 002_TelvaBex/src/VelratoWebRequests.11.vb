@@ -81,10 +81,10 @@ Partial Public NotInheritable Class SilaWebRequests
         End If
         Dim row = rows.Rows(0)
         ' The edit is held when the user lacks the card-edit right. It is also held when the user
-        ' lacks the chart permission and every kind of this account is middle-level.
+        ' lacks the chart permission and the account is a middle level (no card leaf of any kind).
         If Not CardEditRight(c, tx, user) _
             OrElse (Not user.Can(ChartPermission) AndAlso
-                    Not AccountKinds(c, tx, acc, False, False, False).Any(Function(k) Not k.MiddleLevel)) Then
+                    Not AccountKinds(c, tx, acc, False, False, True).Any()) Then
             run.Pending.AddRange(existing.Select(Function(ch) ch.Field.Key))
             run.Reasons.Add(New SilaWebRejection(DesktopCardNoRightCode, "account_id"))
             Return
