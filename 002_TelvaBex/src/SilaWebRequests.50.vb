@@ -128,9 +128,8 @@ Partial Public NotInheritable Class SilaWebRequests
                                                                          costCenter, currencyId, rate, note, mode, discount)
         Dim invoice As Long = header.Item1
         Dim blockedDemands As New List(Of String)
-        RunAsWebUser(c, tx, user, connectionString, Sub() ManufacturingDesktopWriter(c, user, relative, body, invoice, sheetId,
-                                                                                     outputs, raws, contributions, expenses,
-                                                                                     blockedDemands), "WEB_MANUFACTURING_REJECTED")
+        RunAsWebUser(c, tx, user, connectionString, Sub() BuildManufacturingDraft(c, tx, invoice, sheetId, outputs, raws, contributions, expenses,
+                                                                                  mode, relative.GetValueOrDefault(), rawStore, costCenter, currencyId, rate), "WEB_MANUFACTURING_REJECTED")
         ManufacturingDemandLinks(c, tx, body, offline.Device, invoice, sheetId, outputs, blockedDemands)
         For Each blocked In blockedDemands
             reasons.Add(New SilaWebRejection(DesktopDemandLinkCode, blocked))
