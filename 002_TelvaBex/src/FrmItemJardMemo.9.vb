@@ -284,7 +284,7 @@ Partial Public Class FrmItemJardMemo
                                      Dim result As New OpeningResult()
 
                                      If requestedSheet <> 0 Then
-                                         result.Header = SilaItemJardMemoService.GetMemoSheetHeader(sheetID, jardStatus)
+                                         result.Header = SilaItemJardMemoService.ReadSessionHeaderForScreen(SilaItemJardMemoService.FindSessionByFatoraForScreen(sheetID, jardStatus))
                                          Return result
                                      End If
 
@@ -298,7 +298,7 @@ Partial Public Class FrmItemJardMemo
                                      ' When the draft came back with a status other than the sheet
                                      ' status, the header is re-read as a sheet header.
                                      If Not result.NotFound AndAlso sheetID <> 0 AndAlso jardStatus <> DocumentType_Sheet Then
-                                         result.Header = SilaItemJardMemoService.GetMemoSheetHeader(sheetID, DocumentType_Sheet)
+                                         result.Header = SilaItemJardMemoService.ReadSessionHeaderForScreen(SilaItemJardMemoService.FindSessionByFatoraForScreen(sheetID, DocumentType_Sheet))
                                      End If
 
                                      Return result
