@@ -229,14 +229,20 @@ Partial Public NotInheritable Class SilaWebPrints
         Dim user = LoadPrintUser(cs, Convert.ToInt64(job("UserNo"))), kind = CStr(job("Kind"))
         user.SessionID = If(HasValue(job, "SessionID"), CType(job("SessionID"), Guid), Guid.Empty)
         Dim resolvedPaper = "A4"
+        ' Each kind of job goes to its own renderer; an unknown kind is refused.
         Dim pdf = OnSta(Function()
-                            Using deviceService = New SilaDeviceAdapterService(),
-                                  deviceScope = deviceService.TrustedDeviceIdentityScope(),
-                                  cashier = user.UseCashboxSheetPrinting(deviceScope),
-                                  xtraContext = New XtraReportPreviewContext(),
-                                  build = XtraReportBuilder.Begin(job, "Pdf", cashier, CType(job("ShareLinkID"), Long), CType(job("ShareLineRowNo"), Integer), xtraContext)
-                                Return PrintPdfForUser(build, user)
-                            End Using
+                            Select Case kind
+                                Case "invoice" : Return RenderInvoiceJob(cs, user, job, resolvedPaper)
+                                Case "receipt" : Return RenderReceipt(cs, user, Convert.ToInt64(job("SheetID")), Convert.ToInt64(job("DocumentID")), resolvedPaper)
+                                Case "journal", "financialtxn", "count" : Return RenderAdditionalDocument(cs, user, kind, Convert.ToInt64(job("SheetID")), Convert.ToInt64(job("DocumentID")))
+                                Case "statement" : Return RenderStatementJob(cs, user, job)
+                                Case "report" : Return RenderReport(cs, user, job)
+                                Case "device_label" : Return RenderDeviceLabel(job)
+                                Case "sales_summary"
+                                    Dim range As New VelratoReportParams(Txt(job, "Params"))
+                                    Return RenderSalesSummary(cs, user, CDate(range("FromDate")), CDate(range("ToDate")), user.SessionID)
+                                Case Else : Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "")
+                            End Select
                         End Function)
         paper = resolvedPaper
         Return pdf
