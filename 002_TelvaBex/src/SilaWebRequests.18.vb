@@ -166,14 +166,12 @@ Partial Public NotInheritable Class SilaWebRequests
         If doc.Kind = 14 Then
             RunAsWebUser(c, tx, user, user.ConnectionString,
                 Sub()
-                    Using proxy As New SilaManufacturingDocumentWebService(
-                        user.AuthenticatedUserNo, user.OpeningApplication)
-                        Dim manufacturingActions As SilaManufacturingCommandActions =
-                            SilaDocumentCommandOperations.Exec(proxy,
-                                New SilaProxyCommand With {.Sheet = doc.SheetID, .ID = doc.DocumentID,
-                                    .Act = "unpost_invoice", .UserID = user.UserNo},
-                                "WEB_MANUFACTURING_REJECTED")
-                    End Using
+                    ' Posted (0) back to waiting (1), against the snapshot and the valuation
+                    ' preview read in this transaction.
+                    Dim unpost = ManufacturingRequest(c, tx, user, doc, 0, 1,
+                        VelratoManufacturingWebPosting.DocumentSnapshot(c, tx, doc.DocumentID, doc.SheetID), Nothing)
+                    unpost.RevaluationPreviewToken = VelratoManufacturingWebPosting.Preview(c, tx, doc.DocumentID, doc.SheetID, False, unpost.CostAsLastPurchase).Snapshot
+                    VelratoManufacturingWebPosting.Save(c, tx, unpost)
                 End Sub, "WEB_MANUFACTURING_REJECTED")
         ElseIf doc.Kind = 1 OrElse doc.Kind = 2 OrElse doc.Kind = 3 Then
             VelratoInvoiceDocumentLifecycleService.SuspendWithin(
