@@ -159,7 +159,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' Suspending needs a posted document. One that is already waiting has changed since the
         ' client read it.
         If doc.Waiting Then Throw New SilaWebRejection("WEB_DOCUMENT_CHANGED", "document_id")
-        ' Kind 14 skips the web-posting check because it goes through the manufacturing proxy
+        ' Kind 14 skips the web-posting check because it goes through the manufacturing posting
         ' below, run as the web user.
         If doc.Kind <> 14 AndAlso Not CanPostFromWeb(c, tx, doc.Kind, doc.SheetID) _
             Then Throw New SilaWebRejection("WEB_KIND_NOT_AVAILABLE", "kind")
