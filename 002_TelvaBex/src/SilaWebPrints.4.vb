@@ -229,14 +229,20 @@ Partial Public NotInheritable Class SilaWebPrints
         Dim user = LoadPrintUser(cs, Convert.ToInt64(job("UserNo"))), kind = CStr(job("Kind"))
         user.SessionID = If(HasValue(job, "SessionID"), CType(job("SessionID"), Guid), Guid.Empty)
         Dim resolvedPaper = "A4"
+        ' Each kind of job goes to its own renderer; an unknown kind is refused.
         Dim pdf = OnSta(Function()
-                            Using deviceService = New SilaDeviceAdapterService(),
-                                  deviceScope = deviceService.TrustedDeviceIdentityScope(),
-                                  cashier = user.UseCashboxSheetPrinting(deviceScope),
-                                  xtraContext = New XtraReportPreviewContext(),
-                                  build = XtraReportBuilder.Begin(job, "Pdf", cashier, CType(job("ShareLinkID"), Long), CType(job("ShareLineRowNo"), Integer), xtraContext)
-                                Return PrintPdfForUser(build, user)
-                            End Using
+                            Select Case kind
+                                Case "invoice" : Return RenderInvoiceJob(cs, user, job, resolvedPaper)
+                                Case "receipt" : Return RenderReceipt(cs, user, Convert.ToInt64(job("SheetID")), Convert.ToInt64(job("DocumentID")), resolvedPaper)
+                                Case "journal", "financialtxn", "count" : Return RenderAdditionalDocument(cs, user, kind, Convert.ToInt64(job("SheetID")), Convert.ToInt64(job("DocumentID")))
+                                Case "statement" : Return RenderStatementJob(cs, user, job)
+                                Case "report" : Return RenderReport(cs, user, job)
+                                Case "device_label" : Return RenderDeviceLabel(job)
+                                Case "sales_summary"
+                                    Dim range As New VelratoReportParams(Txt(job, "Params"))
+                                    Return RenderSalesSummary(cs, user, CDate(range("FromDate")), CDate(range("ToDate")), user.SessionID)
+                                Case Else : Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "")
+                            End Select
                         End Function)
         paper = resolvedPaper
         Return pdf
@@ -250,14 +256,7 @@ Partial Public NotInheritable Class SilaWebPrints
             ' An omitted session arrives as Guid.Empty.
             identity.User.SessionID = session
             Dim authorityHash = CaptureFinancialAuthority(identity.ConnectionString, identity.User),
-                result = OnSta(Function()
-                                   Using c = New SqlConnection(PrintConnectionString(identity.ConnectionString))
-                                       c.Open()
-                                       BindPrintSession(c, identity.User.SessionID)
-                                       Dim r = CustomerMessagingCenter.RenderStatement(c, identity.User, accountId, fromDate, toDate), facts = CustomerMessagingCenter.StatementReportFacts(accountId, fromDate, toDate)
-                                       Return New XtraReportBuilder(r.Report, "Pdf", user:=identity.User, facts:=facts, reportPrinterProfile:=r.PrinterProfile, schemaVersion:=r.SchemaVersion).Build().SaveBytes().ToArray()
-                                   End Using
-                               End Function)
+                result = OnSta(Function() RenderStatement(identity.ConnectionString, identity.User, accountId, fromDate, toDate))
             ' The authority is captured again after rendering. If it changed, the rendered PDF is
             ' discarded and access is denied.
             If CaptureFinancialAuthority(identity.ConnectionString, identity.User) <> authorityHash Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
@@ -280,10 +279,9 @@ Partial Public NotInheritable Class SilaWebPrints
             identity.User.SessionID = session
             Dim paper = "A4",
                 authorityHash = CaptureFinancialAuthority(identity.ConnectionString, identity.User),
-                result = OnSta(Function()
-                                   Dim r = CustomerMessagingCenter.RenderDocument(identity.ConnectionString, family, sheetId, documentId, afterMade:=beforeExport), f = CustomerMessagingCenter.DocumentReportFacts(identity.ConnectionString, family, sheetId, documentId, r.HasCash, r.HasQrImage)
-                                   Return New XtraReportBuilder(r.Report, "Pdf", user:=identity.User, facts:=f, reportPrinterProfile:=r.PrinterProfile, schemaVersion:=r.SchemaVersion).Build().SaveBytes().ToArray()
-                               End Function)
+                result = OnSta(Function() If(family = "invoice", RenderInvoice(identity.ConnectionString, identity.User, sheetId, documentId, paper, False, beforeExport),
+                                             If(family = "receipt", RenderReceipt(identity.ConnectionString, identity.User, sheetId, documentId, paper, beforeExport),
+                                                RenderAdditionalDocument(identity.ConnectionString, identity.User, family, sheetId, documentId))))
             ' The authority is captured again after rendering. A change discards the PDF and
             ' denies access.
             If CaptureFinancialAuthority(identity.ConnectionString, identity.User) <> authorityHash Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
