@@ -257,7 +257,7 @@ Partial Public Class FrmDoctorCard
             ActiveSpecialtyModules = prepared.Modules
             ShowingClinicalDetails = False
             ApplyClinicalDetailVisibility()
-            ShowPatientView(If(patientOnly, PatientView.WorkspaceOverview, PatientView.GeneralHistory))
+            ShowPatientView(If(patientOnly, PatientView.History, PatientView.Sheet))
             ' The scroll position is reset only when opening a visit, not for the patient
             ' overview.
             If Not patientOnly Then SheetScroll.AutoScrollPosition = New System.Drawing.Point(0, 0)

@@ -82,14 +82,7 @@ Partial Public Class FrmZaldaTorClient
         Dim operatorName = txtRequesterName.Text.Trim()
         Dim message = txtCustomerResponse.Text.Trim()
         Await ExecuteDetailActionAsync(
-            Sub() _linkedTicketFlowService.AddCustomerMessage(
-                New ServiceTicketCustomerMessageRequest(
-                    ticketId,
-                    ZaldaTorApp.ClientId,
-                    rowVersion,
-                    operatorName,
-                    message),
-                CallingUserId),
+            Sub() _transport.AddSharedEvent(ticketId, "ClientMessage", message, operatorName, rowVersion),
             ticketId)
     End Function
 
@@ -102,15 +95,7 @@ Partial Public Class FrmZaldaTorClient
         Dim operatorName = txtRequesterName.Text.Trim()
         Dim comment = txtCustomerResponse.Text.Trim()
         Await ExecuteDetailActionAsync(
-            Sub() _commercialApprovalService.ApproveAction(
-                New ServiceTicketCommercialActionApprovalRequest(
-                    ticketId,
-                    ZaldaTorApp.ClientId,
-                    actionId,
-                    rowVersion,
-                    operatorName,
-                    comment),
-                CallingUserId),
+            Sub() _transport.RespondToCommercialAction(ticketId, actionId, "Approved", operatorName, comment, rowVersion),
             ticketId)
     End Sub
 
@@ -122,15 +107,7 @@ Partial Public Class FrmZaldaTorClient
         Dim operatorName = txtRequesterName.Text.Trim()
         Dim comment = txtCustomerResponse.Text.Trim()
         Await ExecuteDetailActionAsync(
-            Sub() _commercialApprovalService.RejectAction(
-                New ServiceTicketCommercialActionRejectionRequest(
-                    ticketId,
-                    ZaldaTorApp.ClientId,
-                    actionId,
-                    rowVersion,
-                    operatorName,
-                    comment),
-                CallingUserId),
+            Sub() _transport.RespondToCommercialAction(ticketId, actionId, "Rejected", operatorName, comment, rowVersion),
             ticketId)
     End Sub
 
@@ -141,14 +118,7 @@ Partial Public Class FrmZaldaTorClient
         Dim operatorName = txtRequesterName.Text.Trim()
         Dim comment = txtCustomerResponse.Text.Trim()
         Await ExecuteDetailActionAsync(
-            Sub() _finalDecisionService.ApproveResolution(
-                New FinalDecisionResolutionApprovalRequest(
-                    ticketId,
-                    ZaldaTorApp.ClientId,
-                    rowVersion,
-                    operatorName,
-                    comment),
-                CallingUserId),
+            Sub() _transport.RespondToResolution(ticketId, "Accepted", operatorName, comment, rowVersion),
             ticketId)
     End Sub
 
@@ -159,14 +129,7 @@ Partial Public Class FrmZaldaTorClient
         Dim operatorName = txtRequesterName.Text.Trim()
         Dim comment = txtCustomerResponse.Text.Trim()
         Await ExecuteDetailActionAsync(
-            Sub() _finalDecisionService.Dispute(
-                New FinalDecisionDisputeRequest(
-                    ticketId,
-                    ZaldaTorApp.ClientId,
-                    rowVersion,
-                    operatorName,
-                    comment),
-                CallingUserId),
+            Sub() _transport.RespondToResolution(ticketId, "Disputed", operatorName, comment, rowVersion),
             ticketId)
     End Sub
 

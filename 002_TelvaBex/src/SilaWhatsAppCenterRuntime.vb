@@ -623,7 +623,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
            Not String.Equals(current.PendingRemoteCleanupSessionId, sessionId, StringComparison.Ordinal) OrElse
            Not String.Equals(current.PendingLocalCleanupSessionId, sessionId, StringComparison.Ordinal) OrElse
            Not String.IsNullOrWhiteSpace(current.ConnectedNumber) OrElse
-           current.SessionStatus <> SilaWhatsAppDeviceState.Unknown OrElse
+           current.SessionStatus <> SilaWhatsAppSessionStatus.Unknown OrElse
            Not Nullable.Equals(current.CreatedByUser, before.CreatedByUser) OrElse
            Not Nullable.Equals(current.CreatedAtUtc, before.CreatedAtUtc) OrElse
            Not current.UpdatedByUser.HasValue OrElse current.UpdatedByUser.Value <> expectedUser Then
