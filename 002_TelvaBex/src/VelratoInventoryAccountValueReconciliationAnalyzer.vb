@@ -29,7 +29,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
 
         ' Checked after recognition but before any query, so a restricted reader gets the refusal
         ' and no data is read.
-        Dim restrictedRefusal = VelratoTelegramSecrecy.RestrictedReaderRefusal()
+        Dim restrictedRefusal = SilaTelegramSecrecy.RestrictedReaderRefusal()
         If restrictedRefusal IsNot Nothing Then
             result = restrictedRefusal
             Return True

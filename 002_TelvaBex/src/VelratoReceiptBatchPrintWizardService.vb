@@ -535,7 +535,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
                                               draft As SilaReceiptBatchPrintDraft,
                                               logContext As SilaAiLogContext,
                                               askForLimitConfirmation As Boolean) As SilaProcessResult
-        Dim refusal = VelratoTelegramSecrecy.RestrictedReaderRefusal()
+        Dim refusal = SilaTelegramSecrecy.RestrictedReaderRefusal()
         If refusal IsNot Nothing Then Return refusal
         LockBatchPlan(draft, logContext)
         Dim result = SilaAiOrchestrator.ExecutePlan(chatId, draft.Plan, logContext)

@@ -175,6 +175,7 @@ Public NotInheritable Class ZaldaTorRuntime
         ' The outbox sits under contextRoot, so queued reports stay with the activation context
         ' that created them.
         Dim outbox = New ZaldaTorOutbox(Path.Combine(contextRoot, "Outbox"), machineProtector)
+        ZaldaTorOutboxStore.Current = outbox
         Dim deviceIdentity = New ZaldaTorDeviceIdentity() With {
             .IsUnregistered = isUnregistered,
             .WindowsUser = Environment.UserName,
