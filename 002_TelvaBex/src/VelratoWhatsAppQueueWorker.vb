@@ -119,7 +119,7 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
     ''' </summary>
     Private Sub RecordStatus(device As SilaWhatsAppDeviceConfiguration,
                              status As SilaWhatsAppSessionStatus)
-        Dim sink = TryCast(_store, IVelratoWhatsAppSessionStatusSink)
+        Dim sink = TryCast(_store, ISilaWhatsAppSessionStatusSink)
         If sink Is Nothing OrElse device Is Nothing OrElse status = SilaWhatsAppSessionStatus.Unknown Then Return
         Try
             sink.RecordSessionStatus(device.DeviceFingerprint, device.SessionId, status)
@@ -196,7 +196,7 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
     ''' before Sending, because either can change while the job waits.
     ''' </summary>
     Private Function CancelBeforeDispatch(job As SilaWhatsAppOutboxJob, currentStatus As VelratoWhatsAppJobStatus) As Boolean
-        Dim dispatchGate = TryCast(_store, IVelratoWhatsAppSourceDispatchGate)
+        Dim dispatchGate = TryCast(_store, ISilaWhatsAppSourceDispatchGate)
         If dispatchGate IsNot Nothing Then
             Dim sourceDispatchAllowed As Boolean = False
             Try
@@ -857,7 +857,7 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
                                                          cancellationToken As System.Threading.CancellationToken) As Task
         If Not _requireConnectedSession OrElse device Is Nothing OrElse
            String.IsNullOrWhiteSpace(device.SessionId) OrElse
-           TypeOf _store IsNot IVelratoWhatsAppSessionStatusSink OrElse
+           TypeOf _store IsNot ISilaWhatsAppSessionStatusSink OrElse
            Not SilaWhatsAppStatusSyncGate.TryEnter(_runtimeOwnerKey, _clock.UtcNow()) Then
             Return
         End If
