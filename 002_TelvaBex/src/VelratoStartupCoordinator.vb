@@ -267,7 +267,7 @@ Public NotInheritable Class VelratoStartupCoordinator
             Sub()
                 ' A deferred shell transition can complete after the company was
                 ' closed; never restart user services against a dropped scope.
-                If mainForm.IsDisposed OrElse mainForm.ShellDisplayState = VelratoMainFormShellState.CompanySelection Then Return
+                If mainForm.IsDisposed OrElse mainForm.ShellDisplayState = SilaMainShellDisplayState.PreLogin Then Return
                 SilaRuntimeServiceCoordinator.StartUserScope(mainForm)
                 QueueSilentLicenseRefresh(mainForm)
                 StartLicenseMonitor(mainForm)
@@ -370,7 +370,7 @@ Public NotInheritable Class VelratoStartupCoordinator
         If Not SilaActivationRuntime.ShouldStopApplication(candidate) Then Return False
         If SilaActivationRuntime.IsCurrentAuthoritativeStop(candidate) Then Return True
         Dim current = SilaActivationRuntime.LastRefreshResult
-        Return current Is Nothing OrElse current.AuthorityKind <> VelratoLicenseRefreshAuthorityKind.Authoritative
+        Return current Is Nothing OrElse current.AuthorityKind <> SilaLicenseAuthorityKind.Authoritative
     End Function
 
     Private Shared Sub CancelSilentLicenseRefresh()
@@ -910,7 +910,7 @@ Public NotInheritable Class VelratoStartupCoordinator
         ' A clock fault that the centre confirms online gets one more local try.
         If licenseResult.Status <> SilaLocalLicenseInitializationStatus.Ready AndAlso
            licenseResult.IsTransient AndAlso IsClockReason(licenseResult.ReasonCode) AndAlso
-           SilaActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Startup, 8, Nothing).AuthorityKind = VelratoLicenseRefreshAuthorityKind.Authoritative Then
+           SilaActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Startup, 8, Nothing).AuthorityKind = SilaLicenseAuthorityKind.Authoritative Then
             ' The online call happens only when the three earlier conditions hold, because AndAlso
             ' short-circuits.
             Dim tamperRetry = SilaActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
@@ -944,7 +944,7 @@ Public NotInheritable Class VelratoStartupCoordinator
             ' One online refresh is made. Only an authoritative answer followed by a Ready local
             ' read accepts the licence.
             Dim refreshResult = SilaActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Startup, 8, Nothing)
-            If refreshResult.AuthorityKind = VelratoLicenseRefreshAuthorityKind.Authoritative AndAlso
+            If refreshResult.AuthorityKind = SilaLicenseAuthorityKind.Authoritative AndAlso
                SilaActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False).Status = SilaLocalLicenseInitializationStatus.Ready Then
                 Return True
             End If
