@@ -797,7 +797,7 @@ Public NotInheritable Class MedicalServiceExecutionService
 
         ' The draft must point at this same service and bill. Both its declared limit and the file
         ' on disk must stay within 20971520 bytes (20 MiB).
-        If draft.Storage <> SilaArchiveStorage.MedicalServiceAttachment OrElse draft.DocumentID <> context.FatoraID _
+        If draft.Storage <> SilaArchiveStorageKind.ServiceRecord OrElse draft.DocumentID <> context.FatoraID _
             OrElse draft.DocumentType <> context.DocumentType OrElse draft.ServiceID <> context.MedicalServiceID _
             OrElse draft.ByteLimit > 20971520L OrElse New FileInfo(draft.AudioPath).Length > 20971520L Then _
                 Throw New ArgumentException("التسجيل يتجاوز نطاق أو حجم مرفقات الخدمة.")

@@ -186,7 +186,7 @@ Partial Public Module SilaShiftService
     ''' </summary>
     Public Function CloseShiftByAccounts(shiftID As Long, accountRows As DataTable, closeNote As String, ByRef message As String) As Boolean
         Dim shiftCloseResult As SilaShiftCloseResult = Task.Run(
-            Function() CloseShiftByAccountsCoreAsync(shiftID, accountRows, closeNote)).GetAwaiter().GetResult()
+            Function() CloseShiftByAccountsAsync(shiftID, accountRows, closeNote)).GetAwaiter().GetResult()
         message = shiftCloseResult.Message
         Return shiftCloseResult.IsSuccess
     End Function
