@@ -141,31 +141,11 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim dayText As String = h.DocDate.ToString("yyyy-MM-dd", Inv)
             Dim doc_no As String = _reader.DocumentNumber(doc)
             Dim build As Func(Of String, String, Date, String) =
-                Function(docAccount As String, _obsoleteItemNumber As String, _ignoredItemDay As Date) As String
-                    Dim v As String = CType(doc, SilaBranchOutboxEnvelopes).WrapJournalVoucher(_reader.FinancialTxn(doc.Id), 66, doc_no, docAccount, dayText, dayText, PlugTxnDescription, Nothing, doc.Saved)
-                    If v Is Nothing Then Return Nothing
-                    Dim versionLinks As Boolean = Not String.IsNullOrEmpty(_reader.FinancialTxnVersionLinks(doc.Id))
-                    Dim versionedFinancial As String = SilaBranchOutboxEnvelopes.Versioned("financial", doc.Id, "financialtxn.entry", ":" & CType(doc, SilaBranchOutboxEnvelopes).FinancialWatermark, versionLinks, v)
-                    If versionedFinancial Is Nothing Then Return Nothing
-                    Dim changes As JsonObject = SilaBranchOutboxEnvelopes.Changes("financial", versionedFinancial)
-                    Dim versionParties As Boolean = Not String.IsNullOrEmpty(_reader.FinancialTxnVersionParties(doc.Id))
-                    Dim versionBalances As Boolean = Not String.IsNullOrEmpty(_reader.FinancialTxnVersionAccountBalances(doc.Id))
-                    If Not versionParties AndAlso Not versionBalances Then Return SilaBranchOutboxEnvelopes.Frame("financialtxn.entry", changes)
-                    Dim detail As JsonObject = CType(changes("financial"), JsonObject)
-                    If versionParties Then
-                        Dim versionedParties As String = SilaBranchOutboxEnvelopes.VersionedIf("financialTxnParty", doc.Id, "financialtxn.entry", ":p", 0, versionParties)
-                        If versionedParties Is Nothing Then Return Nothing
-                        detail("financialTxnParty") = SilaBranchOutboxEnvelopes.Changes("financialTxnParty", versionedParties)
-                    End If
-                    If versionBalances Then
-                        Dim versionedBalances As String = SilaBranchOutboxEnvelopes.VersionedIf("financialAccountBalance", doc.Id, "financialtxn.entry", ":b", 0, versionBalances)
-                        If versionedBalances Is Nothing Then Return Nothing
-                        detail("financialAccountBalance") = SilaBranchOutboxEnvelopes.Changes("financialAccountBalance", versionedBalances)
-                    End If
-                    Return SilaBranchOutboxEnvelopes.Frame("financialtxn.entry", changes)
+                Function(ref As String, device As String, stamp As Date) As String
+                    Return _reader.BuildPayload(doc, "financialtxn.entry", ref, device, stamp, dayText, Nothing)
                 End Function
-            ' The body is built with a placeholder account, and the builder ignores its other two
-            ' arguments. Its SHA-256 becomes the 64-character hex ref.
+            ' The body is built with a placeholder ref, device and stamp, so its SHA-256, the
+            ' 64-character hex ref, depends only on the content.
             Dim bodyText As String = build("0-00", "00", FixedStamp)
             ' If any step of the builder (envelope, versioning, parties or balances) yields
             ' Nothing, the row is held as ReasonKind.
@@ -200,8 +180,8 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim dayText As String = h.DocDate.ToString("yyyy-MM-dd", Inv)
             Dim doc_no As String = _reader.DocumentNumber(doc)
             Dim build As Func(Of String, String, Date, String) =
-                Function(docAccount As String, _obsoleteItemNumber As String, _ignoredItemDay As Date) As String
-                    Return CType(doc, SilaBranchOutboxEnvelopes).WrapMemoryCount(doc_no, docAccount, dayText, PlugCountDescription, Nothing, VelratoBranchOutboxReader.ToDate("2000-01-01"))
+                Function(ref As String, device As String, stamp As Date) As String
+                    Return _reader.BuildPayload(doc, "stock.count.submit", ref, device, stamp, dayText, Nothing)
                 End Function
             Dim bodyText As String = build("0-00", "00", FixedStamp)
             If bodyText Is Nothing Then
@@ -322,8 +302,8 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim docDay As String = h.Saved.ToString("yyyy-MM-dd", Inv)
             Dim doc_no As String = _reader.DocumentNumber(New VelratoBranchOutboxDocument() With {.Family = "Q", .Kind = 11, .Sheet = h.Sheet, .Id = h.Id})
             Dim build As Func(Of String, String, Date, String) =
-                Function(docAccount As String, _obsoleteItemNumber As String, _ignoredItemDay As Date) As String
-                    Return CType(New VelratoBranchOutboxDocument() With {.Family = "Q", .Kind = 11, .Sheet = h.Sheet, .Id = h.Id, .DocDate = h.Saved.Date, .Saved = h.Saved}, SilaBranchOutboxEnvelopes).WrapMarbleWage(_reader.MarbleDailyWage(h.Id), docAccount, doc_no, docDay, PlugWageDescription)
+                Function(ref As String, device As String, stamp As Date) As String
+                    Return _reader.MarbleWagePayload(row.KeyId, ref, device, stamp, docDay)
                 End Function
             Dim bodyText As String = build("0-00", "00", FixedStamp)
             If bodyText Is Nothing Then

@@ -36,3 +36,17 @@ Partial Public NotInheritable Class SilaBranchOutbox
     End Class
 
 End Class
+
+Partial Public NotInheritable Class SilaBranchOutbox
+
+    Partial Private NotInheritable Class Builder
+
+        ' The ref of a sealed entry: its number and this device's code, as the store writes it
+        ' ("42-D1").
+        Private Function Telegraming(ByVal seq As Long) As String
+            Return seq.ToString(Inv) & "-" & _store.Device.DeviceCode
+        End Function
+
+    End Class
+
+End Class
