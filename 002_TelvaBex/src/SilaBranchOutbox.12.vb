@@ -205,7 +205,10 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 ' notes are cut to five hundred characters
                 cr.Note = Cut500(TxtOf(card, "TreeNote"))
                 If card.Table.Columns.Contains("CurrID") Then cr.CurrencyId = CInt(Math.Max(0L, VelratoBranchOutboxReader.Lng(card("CurrID"))))
-                Return Function(typ, userToken, mt) cr.ApiJson(typ, userToken, mt)
+                Return Function(ref As String, device As String, stamp As DateTime) As String
+                           cr.Ref = ref : cr.Device = device : cr.CapturedUtc = stamp
+                           Return SilaBranchReplayPayloads.BuildAccountCreate(cr)
+                       End Function
             End If
             Dim c As New SilaOfflineItemCardCapture() With {.Name = TxtOf(card, "ItemName"), .Code = TxtOf(card, "ItemCode"), .CanSeePrice = True}
             ' The id is held to 0 … Int32.MaxValue before CInt.
@@ -240,9 +243,12 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Next
             ' the new item's labels go along with the creation
             Dim labels = CreatedItemSlabs(row.KeyId)
-            ' The card values are taken now. The JSON is built later from the type, user token and
-            ' time passed in.
-            Return Function(typ, userToken, mt) c.ApiJson(typ, userToken, mt, labels)
+            ' The card values are taken now. The JSON is built later from the ref, device and time
+            ' passed in.
+            Return Function(ref As String, device As String, stamp As DateTime) As String
+                       c.Ref = ref : c.Device = device : c.CapturedUtc = stamp
+                       Return WithItemSlabs(SilaOfflinePayloads.BuildItemCard(c), labels)
+                   End Function
         End Function
 
         Private Shared Function TxtOf(ByVal card As DataRow, ByVal column As String) As String

@@ -54,8 +54,11 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 End Try
             End If
             Dim createBody As Func(Of String, String, Date, String) =
-                Function(variantMark, sequence, stamp) capture.BuildCreateUrl(variantMark, sequence, stamp)
-            ' The body is built with a fixed variant, sequence and stamp, so the hash depends only
+                Function(ref As String, device As String, stamp As Date) As String
+                    capture.Ref = ref : capture.Device = device : capture.CapturedUtc = stamp
+                    Return SilaOfflinePayloads.BuildCategory(capture)
+                End Function
+            ' The body is built with a fixed ref, device and stamp, so the hash depends only
             ' on the content and equal content gives equal hashes.
             Dim fixedAddress = createBody.Invoke("0-00", "00", FixedStamp)
             Dim pathHash = VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(
@@ -101,7 +104,10 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 capture.PartyId = partyId
             End If
             Dim createBody As Func(Of String, String, Date, String) =
-                Function(variantMark, sequence, stamp) capture.BuildCreateUrl(variantMark, sequence, stamp)
+                Function(ref As String, device As String, stamp As Date) As String
+                    capture.Ref = ref : capture.Device = device : capture.CapturedUtc = stamp
+                    Return SilaBranchReplayPayloads.BuildPartyCreate(capture)
+                End Function
             Dim fixedAddress = createBody.Invoke("0-00", "00", FixedStamp)
             Dim pathHash = VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(
                                 System.Text.Encoding.UTF8.GetBytes(fixedAddress)))
@@ -333,7 +339,11 @@ Partial Public NotInheritable Class SilaBranchOutbox
             End If
             ' The closure keeps edit and slabs, so each later invocation builds from the same
             ' comparison.
-            Return Function(variantMark, sequence, stamp) edit.BuildUpdateUrl(row.Family, slabs, variantMark, sequence, stamp)
+            Return Function(ref As String, device As String, stamp As DateTime) As String
+                       edit.Ref = ref : edit.Device = device : edit.CapturedUtc = stamp
+                       If row.Family = "A" Then Return SilaBranchReplayPayloads.BuildAccountEdit(edit)
+                       Return WithItemSlabs(SilaBranchReplayPayloads.BuildItemEdit(edit), slabs)
+                   End Function
         End Function
 
     End Class
