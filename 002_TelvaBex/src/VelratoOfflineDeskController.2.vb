@@ -136,10 +136,11 @@ Partial Public NotInheritable Class SilaOfflineDeskController
         add(_snapshot.User.CashBoxId, AccountName(_snapshot.User.CashBoxId))
         add(_snapshot.User.CardBoxId, AccountName(_snapshot.User.CardBoxId))
         If _snapshot.Can("receipts.changecashbox.access") Then
-            ' The book kind decides which parent counts. With a parent, the side-2 accounts are
+            ' The book kind decides which parent counts: a currency sale takes its cash on the
+            ' debit side, a purchase pays it from the credit side. With a parent, the side-2 accounts are
             ' offered; without one, accounts of kind 4 or 8 that have no currency or the base
             ' currency are offered.
-            Dim parent = If(book.Kind = MySheetType.Esal, book.EsalParentMa, book.EsalParentDa)
+            Dim parent = If(book.Kind = EngineKind(SilaDeskMode.CurrencySale), book.EsalParentMa, book.EsalParentDa)
             If parent > 0 Then
                 For Each a In CurrencySideAccounts(book, 2)
                     add(a.AccountId, a.Name)
