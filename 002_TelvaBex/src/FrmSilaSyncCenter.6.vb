@@ -62,13 +62,13 @@ Partial Public Class FrmSilaSyncCenter
 
     Private Async Sub RunNowButton_Click(sender As Object, e As EventArgs) Handles RunNowButton.Click
         ' Run-now needs no selected row, unlike the other actions.
-        Await RunAction(Sub() _service.RequestRunNow(), "طُلبت المزامنة الآن؛ يبدأ العامل خلال ثانية.")
+        Await RunAction(Sub() _service.RunNow(), "طُلبت المزامنة الآن؛ يبدأ العامل خلال ثانية.")
     End Sub
 
     Private Async Sub RetryButton_Click(sender As Object, e As EventArgs) Handles RetryButton.Click
         Dim reqId = RowId(FocusedRow())
         If reqId = Guid.Empty Then Return
-        Await RunAction(Sub() _service.RetryRequest(reqId), "أعيد الطلب إلى الطابور؛ يبدأ خلال ثانية.")
+        Await RunAction(Sub() _service.Retry(reqId), "أعيد الطلب إلى الطابور؛ يبدأ خلال ثانية.")
     End Sub
 
     Private Async Sub CancelRequestButton_Click(sender As Object, e As EventArgs) Handles CancelRequestButton.Click
@@ -79,7 +79,7 @@ Partial Public Class FrmSilaSyncCenter
                                        "إلغاء طلب " & SilaWebSyncCenterService.TextOf(row, "KindText"), "")
         ' Nothing = ضغط إلغاء: لا تنفيذ. سبب فارغ مقبول.
         If reason Is Nothing Then Return
-        Await RunAction(Sub() _service.CancelRequest(reqId, reason),
+        Await RunAction(Sub() _service.Cancel(reqId, reason),
                         "أُلغي الطلب؛ يراه مستخدم الويب «ملغى».")
     End Sub
 

@@ -79,7 +79,7 @@ Partial Public Class FrmSilaSyncCenter
         End If
 
         Dim deviceKey = CType(row("DeviceKey"), Guid)
-        Await RunAction(Sub() SilaOfflineDeskSync.PharmacySetDevice(deviceKey, stopIt),
+        Await RunAction(Sub() If stopIt Then _service.StopDevice(deviceKey) Else _service.ResumeDevice(deviceKey),
                         If(stopIt, "أُوقف الجهاز " & codeText & ".", "استؤنف الجهاز " & codeText & "."))
     End Function
 
@@ -156,15 +156,7 @@ Partial Public Class FrmSilaSyncCenter
                 StatusLabel.Text = "اعتماد " & (position + 1).ToString() & " من " & ordered.Count.ToString() & "..."
 
                 'Each approval runs off the screen thread.
-                Dim outcome As SilaWebRequests.SilaWebBatchApproveResult = Await Task.Run(Function()
-                                                                                              If TestApproveRequest IsNot Nothing Then
-                                                                                                  Dim result As New SilaWebRequests.SilaWebBatchApproveResult()
-                                                                                                  result.Approved = TestApproveRequest(documentId)
-                                                                                                  Return result
-                                                                                              End If
-                                                                                              Return SilaOfflineDeskSync.RequestApproveDocument(
-                                                                                                  connectionString, documentId, userNumber)
-                                                                                          End Function)
+                Dim outcome As SilaWebRequests.SilaWebBatchApproveResult = Await Task.Run(Function() ApproveOne(connectionString, userNumber, documentId))
                 ' Returning here still runs the Finally, so the batch flag is cleared even when
                 ' the form closed mid-batch.
                 If Me.IsDisposed Then Return
