@@ -83,7 +83,9 @@ Partial Public NotInheritable Class SilaBranchOutbox
             DocumentShift(row, head, shiftRef, shiftId)
             Dim body As Func(Of String, String, Date, String) =
                 Function(ref As String, dev As String, capturedUtc As Date) _
-                    _reader.BuildPayload(doc, kindName, ref, dev, capturedUtc, sendDate, Nothing)
+                    WithShift(VelratoBranchOutboxReader.Finish(WithWorkOrderFields(
+                        _reader.BuildPayload(doc, kindName, ref, dev, capturedUtc, sendDate, Nothing), doc),
+                        row.Family, docNo, True, head.Kind), shiftRef, shiftId)
             ' The body is rendered with a fixed ref, device and stamp, so the hash depends only on
             ' document content. Real values would change on every tick and make every row look
             ' edited.

@@ -142,7 +142,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim doc_no As String = _reader.DocumentNumber(doc)
             Dim build As Func(Of String, String, Date, String) =
                 Function(ref As String, device As String, stamp As Date) As String
-                    Return _reader.BuildPayload(doc, "financialtxn.entry", ref, device, stamp, dayText, Nothing)
+                    Return VelratoBranchOutboxReader.Finish(_reader.BuildPayload(doc, "financialtxn.entry", ref, device, stamp, dayText, Nothing), "T", doc_no, True, doc.Kind)
                 End Function
             ' The body is built with a placeholder ref, device and stamp, so its SHA-256, the
             ' 64-character hex ref, depends only on the content.
@@ -181,7 +181,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim doc_no As String = _reader.DocumentNumber(doc)
             Dim build As Func(Of String, String, Date, String) =
                 Function(ref As String, device As String, stamp As Date) As String
-                    Return _reader.BuildPayload(doc, "stock.count.submit", ref, device, stamp, dayText, Nothing)
+                    Return VelratoBranchOutboxReader.Finish(_reader.BuildPayload(doc, "stock.count.submit", ref, device, stamp, dayText, Nothing), "J", doc_no, True, doc.Kind)
                 End Function
             Dim bodyText As String = build("0-00", "00", FixedStamp)
             If bodyText Is Nothing Then
@@ -303,7 +303,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim doc_no As String = _reader.DocumentNumber(New VelratoBranchOutboxDocument() With {.Family = "Q", .Kind = 11, .Sheet = h.Sheet, .Id = h.Id})
             Dim build As Func(Of String, String, Date, String) =
                 Function(ref As String, device As String, stamp As Date) As String
-                    Return _reader.MarbleWagePayload(row.KeyId, ref, device, stamp, docDay)
+                    Return VelratoBranchOutboxReader.Finish(_reader.MarbleWagePayload(row.KeyId, ref, device, stamp, docDay), "Q", doc_no, True, 11)
                 End Function
             Dim bodyText As String = build("0-00", "00", FixedStamp)
             If bodyText Is Nothing Then
