@@ -438,7 +438,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 SilaOfflinePayloads.Decimal3(VelratoBranchOutboxReader.D3(VelratoBranchOutboxReader.Dec(mr("Bank")))), "")
             Dim body As Func(Of String, String, Date, String) =
                 Function(superseded, identity, now) ShiftJoinBody(
-                    agg, shiftRef, superseded, identity, now, cash, bank)
+                    agg, shiftRef, shiftId, superseded, identity, now, cash, bank)
             SealShift(row, ShiftJoinKind, body, VelratoBranchOutboxReader.Lng(mr("UserNo")), localDate)
         End Sub
 

@@ -47,6 +47,60 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Return seq.ToString(Inv) & "-" & _store.Device.DeviceCode
         End Function
 
+        ' The shift bodies of the branch, in the company's shift.open, shift.join and shift.close
+        ' contracts. The moment is the branch's local "yyyy-MM-ddTHH:mm:ss" reading, sent as
+        ' client_time; its date is the local date of the offline block.
+        Private Shared Function ShiftRoot(ByVal moment As String, ByVal ref As String, ByVal device As String,
+                                          ByVal at As Date, ByVal documentNo As String) As Newtonsoft.Json.Linq.JObject
+            Dim offline = ShiftOfflineBlock(ref, device, at, moment.Substring(0, 10))
+            If Not String.IsNullOrEmpty(documentNo) Then offline("document_no") = documentNo
+            Return New Newtonsoft.Json.Linq.JObject() From {{"version", "1"}, {"client_time", moment}, {"offline", offline}}
+        End Function
+
+        ' The shift is named by the ref of its sealed open, or by its company id when it has none.
+        Private Shared Sub NameShift(ByVal body As Newtonsoft.Json.Linq.JObject, ByVal shiftRef As String, ByVal shiftId As Long)
+            If Not String.IsNullOrEmpty(shiftRef) Then
+                body("shift_ref") = shiftRef
+            ElseIf shiftId > 0 Then
+                body("shift_id") = shiftId
+            End If
+        End Sub
+
+        Private Shared Function ShiftOpenBody(ByVal moment As String, ByVal shiftNo As String, ByVal ref As String,
+                                              ByVal device As String, ByVal at As Date, ByVal cash As String,
+                                              ByVal bank As String, ByVal note As String) As String
+            Dim body = ShiftRoot(moment, ref, device, at, shiftNo)
+            body("opening_cash") = cash
+            If bank.Length > 0 Then body("opening_bank") = bank
+            If note.Length > 0 Then body("note") = note
+            Return VelratoOfflineCanonicalJson.Write(body)
+        End Function
+
+        Private Shared Function ShiftJoinBody(ByVal moment As String, ByVal shiftRef As String, ByVal shiftId As Long,
+                                              ByVal ref As String, ByVal device As String, ByVal at As Date,
+                                              ByVal cash As String, ByVal bank As String) As String
+            Dim body = ShiftRoot(moment, ref, device, at, Nothing)
+            NameShift(body, shiftRef, shiftId)
+            body("opening_cash") = cash
+            If bank.Length > 0 Then body("opening_bank") = bank
+            Return VelratoOfflineCanonicalJson.Write(body)
+        End Function
+
+        ' A branch close: every account carries its delivered figure, which tells the company it
+        ' is a branch close; journal_sheet_id is the book of the settlement journals.
+        Private Shared Function ShiftCloseRequest(ByVal moment As String, ByVal localDay As String, ByVal note As String,
+                                                  ByVal accounts As Newtonsoft.Json.Linq.JArray, ByVal shiftRef As String,
+                                                  ByVal shiftId As Long, ByVal ref As String, ByVal device As String,
+                                                  ByVal journalSheet As Long, ByVal at As Date) As String
+            Dim body = ShiftRoot(moment, ref, device, at, Nothing)
+            body("offline")("local_date") = localDay
+            NameShift(body, shiftRef, shiftId)
+            body("accounts") = accounts.DeepClone()
+            If note.Length > 0 Then body("note") = note
+            If journalSheet > 0 Then body("journal_sheet_id") = journalSheet
+            Return VelratoOfflineCanonicalJson.Write(body)
+        End Function
+
     End Class
 
 End Class
