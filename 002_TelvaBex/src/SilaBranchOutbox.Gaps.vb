@@ -47,6 +47,44 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Return seq.ToString(Inv) & "-" & _store.Device.DeviceCode
         End Function
 
+        ' The order and work order bodies of the branch, in the company's workorder.delete,
+        ' order.confirm/close/reopen and order.price contracts.
+        Private Shared Function OfflineRoot(ByVal ref As String, ByVal device As String, ByVal at As Date) As Newtonsoft.Json.Linq.JObject
+            Return New Newtonsoft.Json.Linq.JObject() From {{"version", "1"}, {"offline", ShiftOfflineBlock(ref, device, at, Nothing)}}
+        End Function
+
+        ' A work order deleted here: its id, its number and the print of the card before the
+        ' delete, so the company deletes only the card the branch saw.
+        Private Shared Function CValue(ByVal documentNo As String, ByVal workOrderId As Long, ByVal beforePrint As String,
+                                       ByVal ref As String, ByVal device As String, ByVal at As Date) As String
+            Dim body = OfflineRoot(ref, device, at)
+            body("work_order_id") = workOrderId
+            body("before_print") = beforePrint
+            If documentNo.Length > 0 Then body("number") = documentNo
+            Return VelratoOfflineCanonicalJson.Write(body)
+        End Function
+
+        ' A state change of an order the company knows by its sealed ref.
+        Private Shared Function OrderState(ByVal orderRef As String, ByVal ref As String, ByVal device As String, ByVal at As Date) As String
+            Dim body = OfflineRoot(ref, device, at)
+            body("order_ref") = orderRef
+            Return VelratoOfflineCanonicalJson.Write(body)
+        End Function
+
+        ' Prices given here to lines of an order; each line carries its line reference and price.
+        Private Shared Function OrderPriceChanges(ByVal orderRef As String, ByVal lines As Newtonsoft.Json.Linq.JArray,
+                                                  ByVal ref As String, ByVal device As String, ByVal at As Date) As String
+            If lines Is Nothing Then Return Nothing
+            Dim body = OfflineRoot(ref, device, at)
+            body("order_ref") = orderRef
+            Dim sent As New Newtonsoft.Json.Linq.JArray()
+            For Each line In lines.OfType(Of Newtonsoft.Json.Linq.JObject)()
+                sent.Add(New Newtonsoft.Json.Linq.JObject() From {{"line", line("line")}, {"price", line("price")}})
+            Next
+            body("lines") = sent
+            Return VelratoOfflineCanonicalJson.Write(body)
+        End Function
+
         ' The shift bodies of the branch, in the company's shift.open, shift.join and shift.close
         ' contracts. The moment is the branch's local "yyyy-MM-ddTHH:mm:ss" reading, sent as
         ' client_time; its date is the local date of the offline block.

@@ -43,7 +43,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
 
             Dim cardId As Long = row.KeyId
             Dim makeBody As Func(Of String, String, Date, String) =
-                Function(deviceCode As String, sequence As String, at As Date) CValue(documentNo, cardId, deviceCode, sequence, at)
+                Function(deviceCode As String, sequence As String, at As Date) CValue(documentNo, cardId, beforePrint, deviceCode, sequence, at)
             ' Device "0-00", sequence "00" and FixedStamp are fixed, so this hash depends only on
             ' document and card and stays the same across runs and devices.
             Dim bodyHash As String = VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(makeBody("0-00", "00", FixedStamp))))
@@ -250,7 +250,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim branch As Integer = CInt(Math.Max(0L, Math.Min(CLng(Integer.MaxValue), _contract.BranchID)))
             Dim deviceCode As String = _store.Device.DeviceCode
             Dim makeNew As Func(Of Long, Date, String) =
-                Function(messageId As Long, at As Date) makeBody(deviceCode, messageId.ToString(Inv), at)
+                Function(messageId As Long, at As Date) makeBody(Telegraming(messageId), deviceCode, at)
             Dim user As Integer = CInt(Math.Max(0L, Math.Min(CLng(Integer.MaxValue), VelratoBranchOutboxReader.Lng(invoice.Rows(0)("UserNo")))))
             CaptureNew(row, transition, makeBody, makeNew, user, branch, Date.Now.ToString("yyyy-MM-dd", Inv),
                        newOrderState.ToString(Inv), If(row.Seq > 0, row.Gen + 1, row.Gen))
@@ -318,7 +318,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim branch As Integer = CInt(Math.Max(0L, Math.Min(CLng(Integer.MaxValue), _contract.BranchID)))
             Dim deviceCode As String = _store.Device.DeviceCode
             Dim makeNew As Func(Of Long, Date, String) =
-                Function(messageId As Long, at As Date) makeBody(deviceCode, messageId.ToString(Inv), at)
+                Function(messageId As Long, at As Date) makeBody(Telegraming(messageId), deviceCode, at)
             Dim userToken As Newtonsoft.Json.Linq.JToken = o("user")
             Dim user As Integer = CInt(Math.Max(0L, Math.Min(CLng(Integer.MaxValue), If(userToken Is Nothing, 0L, userToken.Value(Of Long)()))))
             Dim dateToken As Newtonsoft.Json.Linq.JToken = o("date")
