@@ -142,3 +142,35 @@ Partial Public NotInheritable Class SilaBranchOutbox
     End Class
 
 End Class
+
+Partial Public NotInheritable Class SilaBranchOutbox
+
+    ''' <summary>
+    ''' Why a branch may not delete or change a document it owns (payroll runs "R", asset
+    ''' movements "V"), checked before anything is written, by the rules the capture trigger
+    ''' enforces: a key at or below the family's marker came from the company, and a frozen entry
+    ''' was answered by it. Empty when the change may go ahead, or when capture is not installed.
+    ''' </summary>
+    Public Shared Function OwnedRefusal(branchConnectionString As String, family As String, key As Long) As String
+        Dim spec = OwnedSpecs.FirstOrDefault(Function(s) s.Family = family)
+        If spec Is Nothing Then Return String.Empty
+        Using connection As New SqlClient.SqlConnection(branchConnectionString)
+            connection.Open()
+            Using command As New SqlClient.SqlCommand(
+                "IF OBJECT_ID(N'dbo." & TableName & "', N'U') IS NULL SELECT 0 ELSE " &
+                "SELECT CASE WHEN EXISTS (SELECT 1 FROM dbo." & TableName & " WHERE Family = '#' AND KeyId = @m AND @k <= ChangeNo) THEN 1 " &
+                "WHEN EXISTS (SELECT 1 FROM dbo." & TableName & " WHERE Family = @f AND KeyId = @k AND Frozen = 1) THEN 2 ELSE 0 END",
+                connection)
+                command.Parameters.Add("@m", SqlDbType.BigInt).Value = spec.MarkKey
+                command.Parameters.Add("@k", SqlDbType.BigInt).Value = key
+                command.Parameters.Add("@f", SqlDbType.Char, 1).Value = family
+                Select Case Convert.ToInt32(command.ExecuteScalar(), Inv)
+                    Case 1 : Return "هذا المستند جاء من الشركة، وتعديله أو حذفه يكون مع الاتصال بالشركة."
+                    Case 2 : Return AnsweredLine
+                    Case Else : Return String.Empty
+                End Select
+            End Using
+        End Using
+    End Function
+
+End Class
