@@ -302,8 +302,8 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim docDay As String = h.Saved.ToString("yyyy-MM-dd", Inv)
             Dim doc_no As String = _reader.DocumentNumber(New VelratoBranchOutboxDocument() With {.Family = "Q", .Kind = 11, .Sheet = h.Sheet, .Id = h.Id})
             Dim build As Func(Of String, String, Date, String) =
-                Function(ref As String, device As String, stamp As Date) As String
-                    Return VelratoBranchOutboxReader.Finish(_reader.MarbleWagePayload(row.KeyId, ref, device, stamp, docDay), "Q", doc_no, True, 11)
+                Function(entryRef As String, device As String, stamp As Date) As String
+                    Return VelratoBranchOutboxReader.Finish(_reader.MarbleWagePayload(row.KeyId, entryRef, device, stamp, docDay), "Q", doc_no, True, 11)
                 End Function
             Dim bodyText As String = build("0-00", "00", FixedStamp)
             If bodyText Is Nothing Then
