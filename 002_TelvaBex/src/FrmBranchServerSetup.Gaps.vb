@@ -20,4 +20,16 @@ Partial Public Class FrmBranchServerSetup
         Return Tuple.Create(choices, main)
     End Function
 
+    ' The cloud registration of this machine is revoked first; only when the cloud confirms is the
+    ' branch's copy marked returned in the company (its link login disabled). An empty company
+    ' connection leaves the company side as it is.
+    Private Shared Function RemoveBranchCloudDevice(companyConnection As String, branchId As Integer,
+                                                    removeCloudDevice As Func(Of String, Boolean)) As Boolean
+        Dim companyDatabase = If(String.IsNullOrWhiteSpace(companyConnection), ReadOpenCompany(),
+                                 New SqlClient.SqlConnectionStringBuilder(companyConnection).InitialCatalog)
+        If Not removeCloudDevice(companyDatabase) Then Return False
+        If Not String.IsNullOrWhiteSpace(companyConnection) Then SilaBranchSeedService.MarkBranchReturned(companyConnection, branchId)
+        Return True
+    End Function
+
 End Class

@@ -14,4 +14,27 @@ Partial Public NotInheritable Class VelratoBranchServerMachine
         End Try
     End Function
 
+    ' Stops offline work of the branch on this machine: its local copy entry leaves the company's
+    ' registry, this machine's profile is removed and «خدمات سيلا» is configured again so it no
+    ' longer refreshes the copy. The local database stays on disk. False when nothing is stored
+    ' for the company or the entry or profile could not be removed.
+    Friend Shared Function StopOffline(companyDatabase As String, removeRegistry As Func(Of String, Integer, Integer),
+                                       removeProfile As Action(Of String), reconfigureService As Func(Of Integer)) As Boolean
+        Dim profile = VelratoBranchProfileStore.TryLoad(companyDatabase)
+        If profile Is Nothing Then Return False
+        Try
+            removeRegistry(TelvaBexModule.OBJ.SQLconn.ConnectionString, profile.BranchID)
+            removeProfile(companyDatabase)
+        Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
+            Trace.WriteLine("Branch offline stop: " & ex.GetType().Name)
+            Return False
+        End Try
+        Try
+            reconfigureService()
+        Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
+            Trace.WriteLine("Branch offline stop, service: " & ex.GetType().Name)
+        End Try
+        Return True
+    End Function
+
 End Class
