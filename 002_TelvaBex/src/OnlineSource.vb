@@ -6,11 +6,8 @@ Public NotInheritable Class OnlineSource
 
     ''' <summary>The open company's connection, or empty when no company is open.</summary>
     Public Function CompanyConnection() As String
-        Try
-            Return TelvaBexModule.OBJ.SQLconn.ConnectionString
-        Catch ex As NullReferenceException
-            Return String.Empty
-        End Try
+        Dim company = TelvaBexModule.OBJ
+        Return If(company Is Nothing OrElse company.SQLconn Is Nothing, String.Empty, company.SQLconn.ConnectionString)
     End Function
 
 End Class
