@@ -99,7 +99,7 @@ Partial Public Class FrmBranchServerSetup
             SetStep(1, "جارٍ…")
             If CloudCompanyCheck.Invoke() Then
                 Dim registered = Await RunAsync(Of String)("يُسجَّل هذا الجهاز لتحديث النسخة من السحابة…",
-                    Function(say) SilaBranchSeedService.RegisterServerMachine(cloudServer, companyDatabase, say))
+                    Function(say) SilaBranchSeedService.RegisterServerMachine(cloudServer, companyDatabase, branch.Id, say))
                 ' A non-empty result is an error message. It only stops the setup when no backup
                 ' file can supply the data.
                 If registered.Length > 0 Then

@@ -62,4 +62,33 @@ Partial Public NotInheritable Class SilaBranchSeedService
             New Progress(Of String)(Sub(text) Say(progress, text)), CancellationToken.None)
     End Function
 
+    ''' <summary>
+    ''' Registers this machine with the cloud for the branch, so its local copy can be refreshed
+    ''' from there. Empty when done, otherwise the line that tells why not.
+    ''' </summary>
+    Public Shared Function RegisterServerMachine(ByVal serverConnectionString As String, ByVal companyDatabase As String,
+            ByVal branchId As Long, ByVal progress As Action(Of String)) As String
+        Say(progress, "يُسجَّل هذا الجهاز لتحديث النسخة من السحابة…")
+        Try
+            VelratoBranchRemoteCopy.CloudDeviceRegistrar.Invoke(companyDatabase, branchId, CancellationToken.None)
+            Return String.Empty
+        Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
+            Return VelratoBranchRemoteCopy.CloudRegisterLine(ex)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Checks that the local copy can take its database name on this engine: True when a
+    ''' database of that name exists that is not a branch copy, which stops the setup.
+    ''' </summary>
+    Public Shared Function PrepareSeedDoor(ByVal serverConnectionString As String, ByVal database As String,
+            ByVal progress As Action(Of String)) As Boolean
+        Using m = New SqlConnection(MasterConnection(serverConnectionString))
+            m.Open()
+            Say(progress, "يُفحص اسم النسخة المحلية على هذا الجهاز…")
+            If Scalar(m, "SELECT DB_ID(@d)", "@d", database) Is Nothing Then Return False
+            Return Scalar(m, "SELECT OBJECT_ID(QUOTENAME(@d)+N'.dbo.TblSilaBranchServer',N'U')", "@d", database) Is Nothing
+        End Using
+    End Function
+
 End Class
