@@ -91,4 +91,65 @@ Partial Public NotInheritable Class SilaBranchSeedService
         End Using
     End Function
 
+    ''' <summary>
+    ''' Registers the branch at the company this program has open: the branch's link login is
+    ''' created (or given a new password) on the company's engine and its secret kept in the
+    ''' company database for the link. False when the company refused it.
+    ''' </summary>
+    Public Shared Function RegisterBranchLogin(ByVal serverConnectionString As String, ByVal companyDatabase As String,
+            ByVal branchId As Long, ByVal branchName As String, ByVal progress As Action(Of String)) As Boolean
+        Dim companyCs = TelvaBexModule.OBJ.SQLconn.ConnectionString
+        Say(progress, "يُسجَّل الفرع «" & branchName & "» في الشركة…")
+        Try
+            Using m = New SqlConnection(MasterConnection(companyCs))
+                m.Open()
+                ApplyLinkLogin(m, DatabaseConnection(companyCs, companyDatabase), LinkLoginName(companyDatabase, branchId),
+                               VelratoBranchServerMachine.NewPassword(24))
+            End Using
+            Return True
+        Catch ex As SqlException
+            Trace.WriteLine("SILA_BRANCH_LINK_LOGIN_PENDING " & SqlNumbers(ex))
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Writes the link to the company (its engine, database, the branch's link login and secret)
+    ''' into the local copy, then lets <paramref name="adopt"/> save it and register the branch.
+    ''' Without a registered login, or when the link cannot be written, the result is failed.
+    ''' </summary>
+    Public Shared Function SignInAndLink(ByVal branchId As Long, ByVal branchName As String, ByVal registered As Boolean,
+            ByVal branchConnectionString As String, ByVal profile As SilaBranchLocalProfile, ByVal companyDatabase As String,
+            ByVal writeLink As Boolean, ByVal referenceUtc As Date,
+            ByVal adopt As Func(Of String, SilaBranchCompanyLinkResult), ByVal progress As Action(Of String)) As SilaBranchCompanyLinkResult
+        If Not registered Then Return New SilaBranchCompanyLinkResult With {.Line = SilaBranchCompanyLink.FailedLine}
+        Try
+            If writeLink Then
+                Dim companyCs = TelvaBexModule.OBJ.SQLconn.ConnectionString
+                Dim login = LinkLoginName(companyDatabase, branchId)
+                Dim secret As Object, engine As String
+                Using c = New SqlConnection(DatabaseConnection(companyCs, companyDatabase))
+                    c.Open()
+                    secret = Scalar(c, "SELECT LoginPassword FROM dbo.TblSilaBranchLinkSecret WHERE LoginName=@l", "@l", login)
+                End Using
+                If secret Is Nothing Then Return New SilaBranchCompanyLinkResult With {.Line = SilaBranchCompanyLink.FailedLine}
+                Using m = New SqlConnection(MasterConnection(companyCs))
+                    m.Open()
+                    engine = NetworkEngineName(m)
+                End Using
+                Using b = New SqlConnection(branchConnectionString)
+                    b.Open()
+                    Exec(b, VelratoBranchServerStore.EnsureLinkColumnsSql)
+                    Exec(b, "UPDATE dbo.TblVelratoBranchServer SET CompanyEngine=@e,CompanyDatabase=@d,CompanyLogin=@l,CompanyPassword=@p WHERE Id=1",
+                         "@e", engine, "@d", companyDatabase, "@l", login, "@p", CStr(secret))
+                End Using
+            End If
+            Say(progress, "يُربط الفرع «" & branchName & "» بالشركة…")
+            Return adopt(branchConnectionString)
+        Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
+            Trace.WriteLine("SILA_BRANCH_LINK_PENDING " & ex.GetType().Name)
+            Return New SilaBranchCompanyLinkResult With {.Line = SilaBranchCompanyLink.FailedLine}
+        End Try
+    End Function
+
 End Class
