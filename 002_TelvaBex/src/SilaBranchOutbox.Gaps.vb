@@ -85,6 +85,41 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Return VelratoOfflineCanonicalJson.Write(body)
         End Function
 
+        ' A work order made or changed here, in the company's workorder.create/update contract:
+        ' the card's fields and lines as they stand, the order it came from (create) or the work
+        ' order it changes with what the company last took of it (update).
+        Private Function WorkOrderRequest(ByVal orderId As Long, ByVal eventType As String, ByVal master As DataRow,
+                                          ByVal state As WorkOrderState, ByVal orderNo As String, ByVal orderRef As String,
+                                          ByVal orderSheet As Long, ByVal orderDoc As Long, ByVal versionRef As String,
+                                          ByVal ref As String, ByVal device As String, ByVal at As Date) As String
+            Dim body = OfflineRoot(ref, device, at)
+            If orderNo.Length > 0 Then body("offline")("document_no") = orderNo
+            body("work_order") = state.FieldsJson()
+            body("lines") = state.LinesJson()
+            If eventType = WorkOrderUpdateKind Then
+                If versionRef.Length > 0 Then body("work_order_ref") = versionRef Else body("work_order_id") = orderId
+                Dim held = HeldWorkOrderState(orderId)
+                If held IsNot Nothing Then
+                    body("old") = held.FieldsJson()
+                    body("old_lines") = held.LinesJson()
+                End If
+            ElseIf orderRef.Length > 0 Then
+                body("order_ref") = orderRef
+            ElseIf orderDoc > 0 Then
+                body("order_sheet_id") = orderSheet
+                body("order_id") = orderDoc
+            End If
+            Return VelratoOfflineCanonicalJson.Write(body)
+        End Function
+
+        ' A new generation of a work order event: the same request under its new entry ref. The
+        ' held state it is measured against is read by WorkOrderRequest itself.
+        Private Shared Function FreshRequest(ByVal device As String, ByVal seq As Long, ByVal fromPrior As Boolean,
+                                             ByVal heldNow As WorkOrderState, ByVal requestOf As Func(Of String, String, Date, String),
+                                             ByVal at As Date) As String
+            Return requestOf(seq.ToString(Inv) & "-" & device, device, at)
+        End Function
+
         ' The shift bodies of the branch, in the company's shift.open, shift.join and shift.close
         ' contracts. The moment is the branch's local "yyyy-MM-ddTHH:mm:ss" reading, sent as
         ' client_time; its date is the local date of the offline block.
