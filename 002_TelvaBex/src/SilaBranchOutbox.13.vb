@@ -66,8 +66,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                              userNo As Integer, localDate As String, hash As String)
             Dim output = body
             ' A pending capture of a different kind (an edit turning into a delete or back) cannot
-            ' be replaced in place. It is voided first and a new capture is made with Gen + 1
-            ' whose superseded body names the voided sequence.
+            ' be replaced in place. It is voided first and the new body is captured anew with Gen + 1.
             If row.State = 1 AndAlso row.Seq > 0L Then
                 Dim prior As SilaOfflineStateInfo = Nothing
                 _bySeq.TryGetValue(row.Seq, prior)
@@ -91,7 +90,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     LoadStates()
                     Dim device = _store.Device.DeviceCode
                     CaptureNew(row, kindName, output,
-                               Function(supersededSeq, stamp) SupersededBody(device, supersededSeq, stamp),
+                               Function(newSeq As Long, stamp As Date) output(Telegraming(newSeq), device, stamp),
                                userNo, deviceNo, localDate, hash, row.Gen + 1)
                     Return
                 End If

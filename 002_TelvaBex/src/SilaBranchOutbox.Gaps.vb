@@ -120,6 +120,69 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Return requestOf(seq.ToString(Inv) & "-" & device, device, at)
         End Function
 
+        ' The bodies of a branch document changed or deleted after it was sent, in the company's
+        ' branch.doc.edit/delete contract: what names the document (company key or origin ref,
+        ' book, number), the print it had before the change, and for an edit its new body.
+        Private Shared Function SupersededBody(ByVal device As String, ByVal ref As String, ByVal at As Date) As String
+            Return VelratoOfflineCanonicalJson.Write(ShiftOfflineBlock(ref, device, at, Nothing))
+        End Function
+
+        Private Function BranchDocHead(ByVal family As Char, ByVal key As Long, ByVal ref As String, ByVal device As String,
+                                       ByVal at As Date, ByVal offlineOf As Func(Of String, String, Date, String)) As Newtonsoft.Json.Linq.JObject
+            Dim touch = Table("IF OBJECT_ID(N'dbo.TblSilaBranchSeedTouch', N'U') IS NULL " &
+                "SELECT TOP(0) CAST('' AS char(64)) BeforePrint, CAST(0 AS bigint) CompanyKey, CAST(0 AS bigint) SheetID, CAST(N'' AS nvarchar(60)) DocNumber ELSE " &
+                "SELECT BeforePrint, ISNULL(CompanyKey, 0) CompanyKey, ISNULL(SheetID, 0) SheetID, ISNULL(DocNumber, N'') DocNumber " &
+                "FROM dbo.TblSilaBranchSeedTouch WHERE Family = @f AND HeaderKey = @k", "@f", family.ToString(), "@k", key)
+            If touch.Rows.Count = 0 Then Return Nothing
+            Dim t = touch.Rows(0)
+            Dim head As New Newtonsoft.Json.Linq.JObject() From {
+                {"version", "1"}, {"family", family.ToString()},
+                {"before_print", Convert.ToString(t("BeforePrint"), Inv).Trim().ToLowerInvariant()},
+                {"book", Convert.ToInt64(t("SheetID"), Inv)}}
+            Dim companyKey = Convert.ToInt64(t("CompanyKey"), Inv)
+            If companyKey > 0 Then
+                head("company_key") = companyKey
+            Else
+                Dim origin = Convert.ToString(ScalarOf("SELECT ISNULL(Ref, '') FROM dbo.TblSilaBranchOutbox WHERE Family = @f AND KeyId = @k",
+                                                       "@f", family.ToString(), "@k", key), Inv)
+                If Not String.IsNullOrEmpty(origin) Then head("origin_ref") = origin
+            End If
+            Dim number = Convert.ToString(t("DocNumber"), Inv).Trim()
+            If number.Length > 0 Then head("number") = number
+            head("offline") = VelratoOfflineCanonicalJson.ToTree(offlineOf(ref, device, at))
+            Return head
+        End Function
+
+        Private Function DeleteBody(ByVal family As Char, ByVal key As Long, ByVal ref As String, ByVal device As String,
+                                    ByVal at As Date, ByVal cs As String, ByVal branchId As Long,
+                                    ByVal offlineOf As Func(Of String, String, Date, String)) As String
+            Dim head = BranchDocHead(family, key, ref, device, at, offlineOf)
+            Return If(head Is Nothing, Nothing, VelratoOfflineCanonicalJson.Write(head))
+        End Function
+
+        ' The edit carries the document's body as the company would take it new, with its kind
+        ' and whether it is approved (posted) here.
+        Private Function EditBody(ByVal family As Char, ByVal key As Long, ByVal kindName As String, ByVal ref As String,
+                                  ByVal device As String, ByVal at As Date, ByVal doc As VelratoBranchOutboxDocument,
+                                  ByVal docNumber As String, ByVal sheetNo As Long, ByVal cs As String, ByVal branchId As Long,
+                                  ByVal offlineOf As Func(Of String, String, Date, String), ByVal sendBody As Boolean,
+                                  ByVal approve As Boolean, ByVal shiftRef As String, ByVal shiftId As Long) As String
+            Dim head = BranchDocHead(family, key, ref, device, at, offlineOf)
+            If head Is Nothing Then Return Nothing
+            head("book") = sheetNo
+            If docNumber.Length > 0 Then head("number") = docNumber
+            head("doc_type") = doc.Kind
+            head("create_kind") = kindName
+            head("approve") = approve
+            If sendBody Then
+                Dim text = WithShift(WithWorkOrderFields(_reader.BuildPayload(doc, kindName, ref, device, at,
+                                     doc.DocDate.ToString("yyyy-MM-dd", Inv), Nothing), doc), shiftRef, shiftId)
+                If text Is Nothing Then Return Nothing
+                head("body") = VelratoOfflineCanonicalJson.ToTree(text)
+            End If
+            Return VelratoOfflineCanonicalJson.Write(head)
+        End Function
+
         ' The shift bodies of the branch, in the company's shift.open, shift.join and shift.close
         ' contracts. The moment is the branch's local "yyyy-MM-ddTHH:mm:ss" reading, sent as
         ' client_time; its date is the local date of the offline block.
