@@ -16,7 +16,7 @@ Partial Public NotInheritable Class VelratoBranchServerMachine
 
     ' Stops offline work of the branch on this machine: its local copy entry leaves the company's
     ' registry, this machine's profile is removed and «خدمات سيلا» is configured again so it no
-    ' longer refreshes the copy. The local database stays on disk. False when nothing is stored
+    ' longer refreshes the copy (its outcome is read by RemoveBackgroundTask). The local database stays on disk. False when nothing is stored
     ' for the company or the entry or profile could not be removed.
     Friend Shared Function StopOffline(companyDatabase As String, removeRegistry As Func(Of String, Integer, Integer),
                                        removeProfile As Action(Of String), reconfigureService As Func(Of Integer)) As Boolean
@@ -30,11 +30,23 @@ Partial Public NotInheritable Class VelratoBranchServerMachine
             Return False
         End Try
         Try
-            reconfigureService()
+            _serviceReconfigured = reconfigureService()
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             Trace.WriteLine("Branch offline stop, service: " & ex.GetType().Name)
+            _serviceReconfigured = -1
         End Try
         Return True
+    End Function
+
+    ' The outcome of configuring «خدمات سيلا» again in the last StopOffline: 0 when the service
+    ' dropped the copy's background refresh (or is not installed), otherwise the installer's code
+    ' (-1 when it could not run), so the user is told to configure the service by hand.
+    Private Shared _serviceReconfigured As Integer
+
+    Friend Shared Function RemoveBackgroundTask() As Integer
+        Dim code = _serviceReconfigured
+        _serviceReconfigured = 0
+        Return code
     End Function
 
 End Class
