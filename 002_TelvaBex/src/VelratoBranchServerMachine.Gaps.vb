@@ -16,8 +16,9 @@ Partial Public NotInheritable Class VelratoBranchServerMachine
 
     ' Stops offline work of the branch on this machine: its local copy entry leaves the company's
     ' registry, this machine's profile is removed and «خدمات سيلا» is configured again so it no
-    ' longer refreshes the copy (its outcome is read by RemoveBackgroundTask). The local database stays on disk. False when nothing is stored
-    ' for the company or the entry or profile could not be removed.
+    ' longer refreshes the copy (its outcome is read by RemoveBackgroundTask). The local
+    ' database stays on disk. False when nothing is stored for the company or the entry or
+    ' profile could not be removed.
     Friend Shared Function StopOffline(companyDatabase As String, removeRegistry As Func(Of String, Integer, Integer),
                                        removeProfile As Action(Of String), reconfigureService As Func(Of Integer)) As Boolean
         Dim profile = VelratoBranchProfileStore.TryLoad(companyDatabase)
