@@ -194,7 +194,7 @@ Partial Public NotInheritable Class LabResultService
         If context.MedicalServiceID = Guid.Empty OrElse entries.Select(Function(entry) entry.Context.MedicalServiceID).Distinct().Count() <> entries.Count Then Throw New ArgumentException("لا يمكن حفظ التحليل نفسه مرتين.")
         ' Every entry must share the first entry's clinic, department and patient. All entries use
         ' the first entry's connection string.
-        If entries.Any(Function(entry) entry.Context.EiadaNo <> context.EiadaNo OrElse entry.Context.DeptNo <> context.DeptNo OrElse entry.Context.SickNo <> context.SickNo) Then Throw New ArgumentException("جميع التحاليل يجب أن تكون من طلب ومريض وقسم واحد.")
+        If entries.Any(Function(entry) entry.Context.EiadaNo <> context.EiadaNo OrElse entry.Context.EiadaTypeNo <> context.EiadaTypeNo OrElse entry.Context.SickNo <> context.SickNo) Then Throw New ArgumentException("جميع التحاليل يجب أن تكون من طلب ومريض وقسم واحد.")
         ' Captured per index, so each draft gets its own SpecimenID back if any entry fails.
         Dim previousSpecimenIds = entries.Select(Function(entry) entry.Draft.SpecimenID).ToArray()
         Try

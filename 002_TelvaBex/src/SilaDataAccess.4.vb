@@ -80,7 +80,7 @@ Private Function ExecutePermissionUserWrite(container As System.Windows.Forms.Co
                                 ' A DBNull group becomes 0, and a new user with group 0 skips the
                                 ' role stamp check.
                                 Dim selectedGroupNo = If(IsDBNull(intendedUser("GroupNo")), 0L, Convert.ToInt64(intendedUser("GroupNo"), CultureInfo.InvariantCulture))
-                                Dim profile As SilaPermissionUserProfileEdit = Nothing
+                                Dim profile As SilaPermissionUserWriteContext = Nothing
                                 If expected IsNot Nothing Then
                                     ' This runs after the control values are applied, so a form
                                     ' that rewrote UserNo or PermissionInstanceID is rejected
@@ -280,22 +280,7 @@ Friend Function BeginInvoiceLineEntryAsync(request As SilaInvoiceLineEntryReques
     ' The field values are copied on the calling thread, so later changes to LineFields do not
     ' reach the background work.
     Dim fieldValues As List(Of KeyValuePair(Of String, Object)) = If(externalMutation, Nothing, SnapshotFieldValues(request.LineFields))
-    Return Task.Run(Function()
-                        Dim session = ShowInvoiceLineEntrySession(request.Invoice, request.Sheet, request.LineNumber, companyToken)
-                        Dim entry = New SilaInvoiceLineEntrySession(session.Connection, session.Transaction, session.Header, CType(Nothing, System.Windows.Forms.Control), request.Invoice, request.Sheet, 0, session.CreatedForMutation, companyToken) With {.SchemaSivont = request.PersonSchema, .SchemaInvoice = request.InvoiceSchema, .AmountFilter = request.AmountFilter}
-                        entry.EnsureLineBaseline()
-                        Dim desired As JObject = Nothing
-                        For Each values In fieldValues
-                            ' Blank keys and null or DBNull values are skipped, so a field cannot
-                            ' be cleared this way. If every entry is skipped, desired stays
-                            ' Nothing.
-                            If values.Key Is Nothing OrElse values.Key.Trim Is Nothing OrElse values.Key.Trim = String.Empty OrElse values.Value Is Nothing OrElse IsDBNull(values.Value) Then Continue For
-                            If desired Is Nothing Then desired = New JObject()
-                            desired(values.Key) = JToken.FromObject(values.Value)
-                        Next
-                        entry.ChangeCurrentHeader(desired)
-                        Return entry
-                    End Function)
+    Return BeginInvoiceLineEntry(request, fieldValues, companyToken)
 End Function
 
 Friend Function CommitInvoiceLineEntryAsync(session As SilaInvoiceLineEntrySession, desired As IDictionary(Of String, Object)) As Task(Of DataRow)
@@ -305,37 +290,8 @@ Friend Function CommitInvoiceLineEntryAsync(session As SilaInvoiceLineEntrySessi
     Dim earlyHeader = session.CurrentHeader
     ' If StopTimeout returns False, nothing is written and the transaction is left as it was.
     If Not session.StopTimeout() Then Throw New DBConcurrencyException("انتهت مهلة حفظ الصنف؛ أعد المحاولة.")
-    Return Task.Run(Function()
-                        Dim isKhadma = sila._SQLI
-                        Dim header = session.CurrentHeader
-                        If DANgar IsNot Nothing Then DANgar.GO_SAVE = True
-                        ' Unless _SQLI is set, the line must be marked valid before any desired
-                        ' values are applied.
-                        If Not isKhadma AndAlso Not (InvoiceLineBooleanValue(header, "Nguaz_Is_Ok")) Then
-                            Throw New DBConcurrencyException("لا يمكن اعتماد الحفظ بدون تأكيد صحة القيم من خلال اختبار التحقق. يُرجى مراجعة الحقول المدخلة والتأكد من صحة القيم 
-قبل إعادة المحاولة. يمكنك أيضًا استخدام خيار (إرجاع آخر حفظ) لاسترجاع آخر نسخة محفوظة من البيانات، أو التراجع عن العملية الحالية باستخدام خيار (تراجع-استرجاع) لإلغاء الحفظ غير المكتمل.")
-                        End If
-                        ApplyInvoiceLineDesiredValues(header, desired)
-                        ' Del is read after the desired values are applied. A deleted line throws
-                        ' and the transaction is not committed.
-                        If Not isKhadma AndAlso header.Table.Columns.Contains("Del") AndAlso InvoiceLineBooleanValue(header, "Del") Then
-                            Throw New DBConcurrencyException("لا يمكن اعتماد الحفظ لأن الصنف قد تغير الآن بواسطة مستخدم آخر. أعد تحميل الصنف وافحص الفواتير لمعرفة ما حدث.")
-                        Else
-                            session.TouchStampPs()
-                            If Not OsamaLibalary.IsDataNachez(header) Then
-                                If Not installDoctor Then
-                                    ' When IsDataNachez is false and installDoctor is off, the
-                                    ' line must carry non-blank persensitydata.
-                                    If Not header.Table.Columns.Contains("persensitydata") OrElse String.IsNullOrWhiteSpace(CStr(header("persensitydata"))) Then
-                                        Throw New ArgumentException("الصنف ليس فيه أي بيانات... يرجى ادخال شيء")
-                                    End If
-                                End If
-                            End If
-                            ' Commit happens only after every guard above has passed.
-                            session.CommitTransaction()
-                        End If
-                        Return session.GetRelatedRow(header)
-                    End Function)
+    Dim commit = New ccr With {.acfk = session, .acfl = desired, .acfm = earlyHeader}
+    Return Task.Run(AddressOf commit.acfn)
 End Function
 
     Private Shared Function TryInsertInvoiceLineWithGuard(quotedTable As String, schemaRows As DataTable, row As DataRow, connection As SqlConnection, transaction As SqlTransaction) As Boolean

@@ -9,6 +9,34 @@ Partial Public Class SilaDataAccess
     Private ReadOnly CulterInfo As Globalization.CultureInfo = Globalization.CultureInfo.CurrentCulture
     Private ReadOnly CulterUIInfo As Globalization.CultureInfo = Globalization.CultureInfo.CurrentUICulture
 
+    ' One control's value into the row's column of the same name, by the legacy save rules: Tag
+    ' "SKIP_Save" keeps the control out; images go in as JPEG bytes, editors as their EditValue,
+    ' check boxes as their state, pickers and number boxes as their value, bound combo boxes as
+    ' their SelectedValue, other controls as their text. An empty value goes in as DBNull (a blank
+    ' text too, unless the column is text).
+    Private Sub ApplyLegacyControlValue(row As DataRow, column As DataColumn, control As Windows.Forms.Control)
+        If String.Equals(Convert.ToString(control.Tag, Globalization.CultureInfo.InvariantCulture), "SKIP_Save", StringComparison.Ordinal) Then Return
+        Dim value As Object
+        If TypeOf control Is Windows.Forms.PictureBox OrElse TypeOf control Is DevExpress.XtraEditors.PictureEdit Then
+            value = EncyrptImge(control)
+        ElseIf TypeOf control Is DevExpress.XtraEditors.BaseEdit Then
+            value = CType(control, DevExpress.XtraEditors.BaseEdit).EditValue
+        ElseIf TypeOf control Is Windows.Forms.CheckBox Then
+            value = CType(control, Windows.Forms.CheckBox).Checked
+        ElseIf TypeOf control Is Windows.Forms.DateTimePicker Then
+            value = CType(control, Windows.Forms.DateTimePicker).Value
+        ElseIf TypeOf control Is Windows.Forms.NumericUpDown Then
+            value = CType(control, Windows.Forms.NumericUpDown).Value
+        ElseIf TypeOf control Is Windows.Forms.ComboBox AndAlso CType(control, Windows.Forms.ComboBox).ValueMember <> "" Then
+            value = CType(control, Windows.Forms.ComboBox).SelectedValue
+        Else
+            value = control.Text
+        End If
+        If value IsNot Nothing AndAlso Not TypeOf value Is IConvertible AndAlso Not TypeOf value Is Byte() Then value = value.ToString()
+        If value Is Nothing OrElse (TypeOf value Is String AndAlso column.DataType IsNot GetType(String) AndAlso CStr(value).Trim() = "") Then value = DBNull.Value
+        row(column) = value
+    End Sub
+
     Public Function GetDataTableAsync(ByVal query As String) As Task(Of DataTable)
         Return Task.Run(Function() GetDataTable(query))
     End Function

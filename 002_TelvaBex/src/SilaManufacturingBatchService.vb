@@ -50,7 +50,16 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
     ) As VelratoManufacturingBatchDocument
         ' A display read without update locks, passed to RetryDisplayRead.
         Return SilaInvoiceDocumentPostingService.RetryDisplayRead(
-            Function() Load(connectionString, Nothing, invoice, sheet, False))
+            Function()
+                Using con As New SqlConnection(connectionString)
+                    con.Open()
+                    Using tx = con.BeginTransaction()
+                        Dim document = Load(con, tx, invoice, sheet, False)
+                        tx.Commit()
+                        Return document
+                    End Using
+                End Using
+            End Function)
     End Function
 
     Public Shared Function Load(

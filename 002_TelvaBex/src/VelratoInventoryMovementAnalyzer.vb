@@ -62,7 +62,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
         If Not IsInventoryAnalysisPendingType(pending.PendingEntityType) Then Return False
 
         ' A refusal returns before the pending plan is removed, so the plan stays in the store.
-        Dim accessRefusal As SilaProcessResult = VelratoTelegramSecrecy.RestrictedReaderRefusal()
+        Dim accessRefusal As SilaProcessResult = SilaTelegramSecrecy.RestrictedReaderRefusal()
         If accessRefusal IsNot Nothing Then
             result = accessRefusal
             Return True
@@ -114,7 +114,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
             Return SilaProcessResult.CreateFailure("انتهت صلاحية اختيار الصنف. أرسل طلب التحليل مرة أخرى.", "")
         End If
 
-        Dim accessRefusal As SilaProcessResult = VelratoTelegramSecrecy.RestrictedReaderRefusal()
+        Dim accessRefusal As SilaProcessResult = SilaTelegramSecrecy.RestrictedReaderRefusal()
         If accessRefusal IsNot Nothing Then Return accessRefusal
 
         SilaAiSessionStore.RemovePendingPlan(pending.SessionId)
