@@ -1,7 +1,7 @@
 ' The refusal that the Telegram analysis and batch-print services give a reader whose document
 ' clearance is restricted: they read totals across all documents, secret ones included, so such a
 ' reader gets no answer at all. A clearance that cannot be read is treated as restricted.
-Friend NotInheritable Class SilaTelegramSecrecy
+Partial Friend NotInheritable Class SilaTelegramSecrecy
 
     Friend Const RefusalText As String = "هذا الطلب غير متاح لحسابك؛ صلاحية الاطلاع على المستندات السرية مقيدة."
 

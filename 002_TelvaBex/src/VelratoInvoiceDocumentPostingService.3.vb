@@ -393,6 +393,26 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
                 CLng(link("SourceDocumentType")))
         End If
     End Sub
+    ''' <summary>
+    ''' The source invoice's header and lines as they stand, every column, lines in IDNumber
+    ''' order, so any change to the source between the two reads changes the history text.
+    ''' </summary>
+    Private Shared Sub AppendEffectiveHistory(
+            ByVal con As SqlConnection,
+            ByVal tx As SqlTransaction,
+            ByVal text As StringBuilder,
+            ByVal sourceInvoice As Long,
+            ByVal sourceSheet As Long)
+        For Each sql In {"SELECT * FROM dbo.TblFatora WITH(HOLDLOCK) WHERE FatoraID=@id AND DocumentType=@sheet",
+                         "SELECT * FROM dbo.TblFatoraHaraka WITH(HOLDLOCK) WHERE FatoraID=@id AND DocumentType=@sheet ORDER BY IDNumber"}
+            Dim rows = Query(con, tx, sql, "@id", sourceInvoice, "@sheet", sourceSheet)
+            For Each row As DataRow In rows.Rows
+                AppendSnapshotRow(
+                    text, row, rows.Columns.Cast(Of DataColumn)().Select(
+                        Function(c) c.ColumnName))
+            Next
+        Next
+    End Sub
     Private Shared Sub AppendZeroCountHistory(
             ByVal con As SqlConnection,
             ByVal tx As SqlTransaction,
