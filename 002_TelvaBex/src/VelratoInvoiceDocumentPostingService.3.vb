@@ -403,7 +403,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
             ByVal text As StringBuilder,
             ByVal sourceInvoice As Long,
             ByVal sourceSheet As Long)
-        For Each sql In {"SELECT * FROM dbo.TblFatora WITH(HOLDLOCK) WHERE FatoraID=@id AND DocumentType=@sheet",
+        For Each sql As String In {"SELECT * FROM dbo.TblFatora WITH(HOLDLOCK) WHERE FatoraID=@id AND DocumentType=@sheet",
                          "SELECT * FROM dbo.TblFatoraHaraka WITH(HOLDLOCK) WHERE FatoraID=@id AND DocumentType=@sheet ORDER BY IDNumber"}
             Dim rows = Query(con, tx, sql, "@id", sourceInvoice, "@sheet", sourceSheet)
             For Each row As DataRow In rows.Rows
