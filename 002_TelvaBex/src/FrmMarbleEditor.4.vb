@@ -233,12 +233,12 @@ Partial Public Class FrmMarbleEditor
     End Sub
 
     Friend Function SelectLine(ByVal lineID As Long) As Boolean
-        Dim line As LineState = _lines.FirstOrDefault(Function(x) x.IdentityKey = lineID)
+        Dim line As LineState = _lines.FirstOrDefault(Function(x) x.Source.LineID = lineID)
         Return line IsNot Nothing AndAlso SwitchLine(line)
     End Function
 
     Friend Sub CheckLine(ByVal lineID As Long, ByVal isChecked As Boolean)
-        Dim idx As Integer = _lines.FindIndex(Function(x) x.IdentityKey = lineID)
+        Dim idx As Integer = _lines.FindIndex(Function(x) x.Source.LineID = lineID)
         If idx < 0 OrElse idx >= GridViewLines.DataRowCount Then Return
         If isChecked Then
             GridViewLines.SelectRow(idx)

@@ -165,7 +165,7 @@ Partial Public Class FrmMojmalDakhl
                 VelratoNumberFormat.Capture(formattingConnString)
             _reportFooterPresenter.ConfigureCapturedNumbers(
                 profitFooterNumbers,
-                Function() profitFooterNumbers.UsesAccountPrecision)
+                Function() profitFooterNumbers.BelongsTo(OBJ.SQLconn.ConnectionString))
             ' Kmia is formatted as a quantity; the price, cost, commission, discount and profit
             ' fields are formatted as amounts.
             _reportNumberGrid = VelratoNumberDisplayHooks.AttachGridCaptured(

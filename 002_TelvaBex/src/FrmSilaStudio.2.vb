@@ -299,7 +299,7 @@ Partial Public Class FrmSilaStudio
         Dim thread As New Thread(
             Sub()
                 Try
-                    source.SetResult(VelratoReportStudioRenderer.Render(activeContext, definition, run, token))
+                    source.SetResult(VelratoReportStudioRenderer.Render(activeContext, definition, run))
                 Catch ex As Exception
                     ' Render failures surface to the awaiting caller through the task.
                     source.SetException(ex)

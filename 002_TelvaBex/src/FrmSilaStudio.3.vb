@@ -16,7 +16,7 @@ Partial Public Class FrmSilaStudio
             ' Local copy so the background call uses the context captured here, not a later
             ' reassignment of the field.
             Dim ctx = context
-            Dim caps = Await Task.Run(Function() VelratoReportStudioContext.CapabilitiesFor(ctx))
+            Dim caps = Await Task.Run(Function() SilaReportStudioService.Catalog(ctx))
             ' The form may have closed while capabilities loaded, so the catalog is not applied.
             If IsDisposed OrElse lifetime.IsCancellationRequested Then Return
             ApplyCatalog(caps)
@@ -52,7 +52,7 @@ Partial Public Class FrmSilaStudio
         Try
             If context IsNot Nothing Then
                 Dim ctx = context
-                Await Task.Run(Sub() VelratoReportStudioContext.EnsureNative(ctx))
+                Await Task.Run(Sub() SilaReportStudioService.Demand(ctx))
             End If
             Await action()
             Return True
@@ -124,7 +124,7 @@ Partial Public Class FrmSilaStudio
             Dim ctx = context
             Status("يقرأ البيانات ويحسب التقرير…")
             run = Await Task.Run(Function()
-                                     Dim res = SilaReportRunner.Run(definition, ctx)
+                                     Dim res = SilaReportStudio.Run(ctx, definition, token)
                                      Return res
                                  End Function, token)
         End If
@@ -148,7 +148,7 @@ Partial Public Class FrmSilaStudio
         Try
             Status("يطابق النتيجة بالرقم الرسمي…")
             Dim badge As String = Await Task.Run(
-                    Function() VelratoReportStudioContext.CompareOfficial(ctx, run), token)
+                    Function() SilaReportStudioReconcile.Line(ctx, run, token), token)
             ' Drops the badge if the form has closed or currentRun no longer refers to this run,
             ' so a slow comparison never marks a newer result.
             If IsDisposed OrElse currentRun IsNot run Then Return

@@ -72,7 +72,9 @@ Partial Public Class FrmSilaStudio
         requestCancel = CancellationTokenSource.CreateLinkedTokenSource(lifetime.Token)
         Dim token = requestCancel.Token
         Dim replyText As String = Nothing
-        Dim ok = Await Work(Function() DoSend(user, token, replyText))
+        Dim ok = Await Work(Async Function()
+                                replyText = Await DoSend(user, token)
+                            End Function)
         ' The form may have closed during the await.
         If IsDisposed Then Return
         FinishSteps(Not ok)

@@ -5,7 +5,7 @@ Partial Public Class FrmSilaStudio
     Inherits DevExpress.XtraEditors.XtraForm
 
     Private Async Function RefreshLibraryAsync() As Task
-        Dim result = Await Task.Run(Function() JObject.Parse(context.RoutinesModule.GetJsonReportsList(False)), lifetime.Token)
+        Dim result = Await Task.Run(Function() SilaReportStudioRepository.Execute(context, "list", New JObject()), lifetime.Token)
         ' The form can be closed while the list loads, so its controls are not touched after that.
         If IsDisposed Then Return
         reports.Clear()
@@ -67,17 +67,17 @@ Partial Public Class FrmSilaStudio
 
     Private Async Sub RestoreClicked(sender As Object, e As EventArgs) Handles RestoreButton.Click
         If context Is Nothing Then Return
-        Await Work(AddressOf RestoreSavedAsync)
+        Await Work(AddressOf RestoreSelectedRevisionAsync)
     End Sub
 
     Private Async Sub ShareClicked(sender As Object, e As EventArgs) Handles ShareButton.Click
         If context Is Nothing Then Return
-        Await Work(AddressOf ShareSavedAsync)
+        Await Work(AddressOf ShareReportAsync)
     End Sub
 
     Private Async Sub FavouriteClicked(sender As Object, e As EventArgs) Handles FavouriteButton.Click
         If context Is Nothing Then Return
-        Await Work(AddressOf FavouriteSavedAsync)
+        Await Work(AddressOf ToggleFavouriteAsync)
     End Sub
 
     Private Async Sub ReadyDoubleClicked(sender As Object, e As EventArgs) Handles ReadyView.DoubleClick

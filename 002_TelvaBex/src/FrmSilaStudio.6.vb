@@ -93,7 +93,7 @@ Partial Public Class FrmSilaStudio
     Private Async Sub ChooseSendAccount(sender As Object, e As EventArgs) _
         Handles AccountPickButton.Click, WhatsAppButton.Click
         If busy OrElse context Is Nothing Then Return
-        Await Work(Function() PickSendAccountAsync())
+        Await Work(Function() ChooseSendAccountAsync())
     End Sub
 
     ''' <summary>

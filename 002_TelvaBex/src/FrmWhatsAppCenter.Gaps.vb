@@ -1,6 +1,9 @@
 Partial Public Class FrmWhatsAppCenter
-    ''' <summary>Checks one number through the current runtime; closing the form cancels it.</summary>
-    Private Function VerifyCurrentPhoneAsync(recipientE164 As String) As Task(Of SilaWhatsAppPhoneVerificationResult)
-        Return _runtime.CheckWhatsAppPhoneAsync(recipientE164, _uiCancellation.Token)
+
+    ' Queues one archive file for the recipient and message fixed by the first confirmed batch.
+    ' The file's own request id keeps a retry from queueing it twice.
+    Private Function EnqueueArchiveFile(archiveFile As SilaWhatsAppArchiveFile, accountIdValue As Long) As SilaWhatsAppOutboxJob
+        Return _runtime.Enqueue(archiveFile.RequestId, _archiveRecipient, _archiveMessage, "Archive", archiveFile.SourceId, Nothing, Nothing, archiveFile.BuildAttachment(), accountIdValue)
     End Function
+
 End Class

@@ -235,7 +235,7 @@ Partial Public Class UcSilaReligiousPanelHorizontal
         If snapshot.HijriDay IsNot Nothing Then
             caption &= "  •  " & snapshot.HijriDay.DayNumber.ToString(CultureInfo.InvariantCulture) &
                 " " & snapshot.HijriDay.MonthAr & " " & snapshot.HijriDay.YearNumber.ToString(CultureInfo.InvariantCulture) & " هـ" &
-                If(snapshot.HijriDay.Status = HijriMonthSourceStatus.Expected, " • متوقع", String.Empty)
+                If(snapshot.HijriDay.Status = SilaReligiousHijriStatus.Expected, " • متوقع", String.Empty)
         End If
         Return caption
     End Function
