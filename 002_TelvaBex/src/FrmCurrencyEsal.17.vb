@@ -218,7 +218,7 @@ Partial Public Class FrmCurrencyEsal
                     Dim currencyId = printBalanceCurrencyId
                     Dim systemCurrencyIdSnapshot = SystemCurrencyId
                     printBalanceFallback = Await Task.Run(Function()
-                                                               Return SilaAccountBalance.GetBalance(
+                                                               Return SilaInventoryAtomicOperations.ReadAccountBalance(
                                                                    companySource, accountId, currencyId, systemCurrencyIdSnapshot)
                                                            End Function)
                 Catch ex As Exception

@@ -33,7 +33,7 @@ Partial Public Class FrmFinalTableFatora
             Return False
         End If
         If result.Context IsNot Nothing Then
-            If Not Await Task.Run(Function() HasActiveMainFirmWorkContext(result.Context)) Then Return False
+            If Not Await Task.Run(Function() SilaScopedAccountBalance.IsCurrentRequest(result.Context)) Then Return False
             ' Checked again because the context test awaited a second time, during which state
             ' could change.
             If IsDisposed OrElse version <> _finalCompanyVersion OrElse
