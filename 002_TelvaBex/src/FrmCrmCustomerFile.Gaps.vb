@@ -30,4 +30,10 @@ Partial Public Class FrmCrmCustomerFile
         BtnRefresh_Click(BtnRefresh, EventArgs.Empty)
     End Sub
 
+    ''' <summary>Per-currency balances (CurrName, Balance) of the card party's account, read through its CRM party.</summary>
+    Private Function GetPartyBalance(partyId As Long) As DataTable
+        Dim crmId = SilaCrmCustomerFileData.EnsureCrmParty(service, partyId)
+        Return If(crmId > 0, SilaCrmDesktop.FinancialSummary(service, "Party", crmId), New DataTable())
+    End Function
+
 End Class

@@ -232,14 +232,14 @@ Partial Public Class FrmCrmEditor
                             account.Text = SilaCrmDesktop.AccountCaption(accountId)
                         End Using
                     Case ButtonPredefines.Plus
-                        Dim accountId = SilaCrmDesktop.CreateAccount(service)
+                        Dim accountId = SilaCrmDesktop.ChooseAccount(Me, If(editors.ContainsKey("Name"), editors("Name").Text, ""), True)
                         If accountId > 0 Then
                             account.Tag = accountId
                             account.Text = SilaCrmDesktop.AccountCaption(accountId)
                         End If
                     Case Else
                         ' The account form opens only when an account is linked.
-                        If CLng(account.Tag) > 0 Then SingleTabManager.OpenForm(New FrmCrmAccount With {.accountId = CLng(account.Tag)})
+                        If CLng(account.Tag) > 0 Then Call New FrmCrmAccount With {.accountId = CLng(account.Tag)}.Show(Me)
                 End Select
             End Sub
             Return account

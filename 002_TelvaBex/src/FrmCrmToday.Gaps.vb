@@ -11,4 +11,17 @@ Partial Public Class FrmCrmToday
         If retry IsNot Nothing AndAlso DevExpress.XtraEditors.XtraMessageBox.Show(Me, "هل تريد إعادة المحاولة؟", message, MessageBoxButtons.RetryCancel, MessageBoxIcon.Question) = DialogResult.Retry Then retry()
     End Sub
 
+    ''' <summary>The first load of the day's work, run once the window is shown so the refresh timer can start.</summary>
+    Private Sub imx()
+        LoadData()
+    End Sub
+
+    ''' <summary>Shows one field day's visits and their summary line.</summary>
+    Private Sub FillRoute(route As DataTable)
+        RouteGrid.DataSource = route
+        FormatExtraGrid(RouteView)
+        RouteSummary.Text = RouteSummaryText(route)
+        UpdateActions()
+    End Sub
+
 End Class

@@ -13,7 +13,7 @@ Partial Public Class FrmSlabEditor
         ' If no grid row is focused, fall back to the slab loaded in the editors so the refresh
         ' still lands on it.
         If focusedBarcode = 0 Then focusedBarcode = CurrentBarcodeId()
-        Dim rows = Await Task.Run(Function() SilaSlabBarcodeService.ListByItem(requestedItemId, showSold))
+        Dim rows = Await Task.Run(Function() SilaSlabBarcodeService.LoadItemSlabs(requestedItemId, showSold))
         ' The form may have closed while the list was loading, so the new table is disposed here;
         ' nothing else would own it.
         If IsDisposed Then
@@ -90,7 +90,7 @@ Partial Public Class FrmSlabEditor
         Dim thickness As Decimal = ReadEditorDecimal(ThicknessEditor)
         SetBusy(True)
         Try
-            Dim result = Await Task.Run(Function() SilaSlabBarcodeService.GenerateBatch(targetItemId, unitId, targetItemName, count, length, width, pack, thickness))
+            Dim result = Await Task.Run(Function() SilaSlabBarcodeService.AddSlabs(targetItemId, unitId, pack, length, width, thickness, count, targetItemName))
             If IsDisposed Then Exit Sub
             If result.InsertedIds Is Nothing OrElse result.InsertedIds.Count = 0 Then
                 ShowWarning(JoinMessages(result.Message, result.ErrorText, "لم تتم إضافة أي لوح."))
@@ -154,7 +154,7 @@ Partial Public Class FrmSlabEditor
         Dim recordItemName As String = _itemName
         SetBusy(True)
         Try
-            Dim result = Await Task.Run(Function() SilaSlabBarcodeService.SaveBarcode(record, recordItemName))
+            Dim result = Await Task.Run(Function() SilaSlabBarcodeService.Save(record, recordItemName))
             If IsDisposed Then Exit Sub
             ' Failed shows the error details dialog. Any other outcome only shows a warning.
             Select Case result.Outcome
@@ -204,7 +204,7 @@ Partial Public Class FrmSlabEditor
         If ConfirmDeletes AndAlso XtraMessageBox.Show(Me, text, DialogCaption, MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then Exit Sub
         Dim deleteItemId As Long = _itemId
         Dim deleteItemName As String = _itemName
-        Await RunDeleteAsync(Function() SilaSlabBarcodeService.DeleteBarcodes(selectedIds, deleteItemId, deleteItemName), String.Empty)
+        Await RunDeleteAsync(Function() SilaSlabBarcodeService.DeleteSlabs(deleteItemId, selectedIds, deleteItemName), String.Empty)
     End Sub
 
     Private Async Sub BtnDeletePack_Click(sender As Object, e As EventArgs) Handles BtnDeletePack.Click

@@ -40,11 +40,11 @@ Partial Public Class FrmSlabEditor
         Try
             Dim message As String
             If dissolving Then
-                Dim res = Await Task.Run(Function() SilaSlabVariantService.DissolveSubPackBarcodes(connStr, itemId, selected))
+                Dim res = Await Task.Run(Function() VelratoSlabSubPacks.Dissolve(connStr, itemId, selected))
                 message = "تم فك الحزمة الفرعية؛ " & res.ToString(Globalization.CultureInfo.InvariantCulture) & " لوح يُباع منفردًا الآن."
             Else
                 Dim code = String.Empty
-                Dim result = Await Task.Run(Function() SilaSlabVariantService.NewSubPackBarcode(connStr, itemId, selected, code))
+                Dim result = Await Task.Run(Function() VelratoSlabSubPacks.Create(connStr, itemId, selected, code))
                 ' The form may have closed during the await, so it stops before touching any
                 ' control.
                 If IsDisposed Then Return
@@ -86,7 +86,7 @@ Partial Public Class FrmSlabEditor
            XtraMessageBox.Show(Me, "حذف الحزمة " & pack & ": يُحذف كل لوح غير مباع وغير مستخدم في فاتورة (" & referenced.ToString(Globalization.CultureInfo.InvariantCulture) & " لوح ظاهر في القائمة)، ويبقى المباع والمستخدم في فواتير." & Environment.NewLine & "متابعة؟",
                                DialogCaption, MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then Return
         Dim itemId = _itemId, itemName = _itemName
-        Await RunDeleteAsync(Function() SilaSlabVariantService.DeletePackBarcodesWithFiles(OBJ.SQLconn.ConnectionString, itemId, itemName, OBJ.CO.ConnectionString, pack), pack)
+        Await RunDeleteAsync(Function() SilaSlabBarcodeService.DeletePack(itemId, pack, itemName), pack)
     End Function
 
     Private Async Function RunDeleteAsync(work As Func(Of VelratoSlabDeleteResult), pack As String) As Task

@@ -32,7 +32,8 @@ Partial Public Class FrmFinancialStatements
                 ' ends on December 31 of that year.
                 initialEnd = initialStart.AddYears(1).AddDays(-1)
                 Dim initialResult = Await Task.Run(Function()
-                                                       Return SilaFinancialStatementsService.EnsureInitialJournalPeriod(initialStart, initialEnd)
+                                                       Return VelratoFinancialStatementsSchemaService.SavePeriod(0L, initialStart.Year.ToString(), initialStart, initialEnd, SilaFinancialPeriodKind.Annual,
+                                                                    VelratoFinancialStatementsSchemaService.DefaultProfile(initialStart), 1D, True)
                                                    End Function)
 
                 If Not initialResult.Success Then Throw New Exception(initialResult.Message)
@@ -87,8 +88,8 @@ Partial Public Class FrmFinancialStatements
                 Dim request = _currentRequest
                 Dim scope = Nothing
                 Dim scopedResult = Await Task.Run(Function()
-                                                      Return SilaFinancialStatementsService.GetStatementPackageScoped(
-                                                          request, selectedBranch, connectionString, _Lang, scope)
+                                                      scope = SilaFinancialStatementsScopedRead.CaptureScope(connectionString, selectedBranch)
+                                                      Return SilaFinancialStatementsScopedRead.ReadDraft(request, scope)
                                                   End Function)
                 If scopedResult.State = SilaFinancialReadState.Complete AndAlso scopedResult.Package IsNot Nothing Then
                     _currentScope = scope
@@ -109,7 +110,7 @@ Partial Public Class FrmFinancialStatements
             ' A selected issue shows its approved package instead of live figures.
             If issueID <> 0 Then
                 _currentPackage = Await Task.Run(Function()
-                                                 Return SilaFinancialStatementsService.GetIssuePackageForPeriod(periodID, issueID, _Lang)
+                                                 Return SilaFinancialStatementsService.LoadApproved(issueID)
                                                  End Function)
                 _currentRequest = SilaFinancialStatementsService.GetRequestForPeriod(periodID)
             Else
