@@ -169,8 +169,8 @@ Partial Public Class FrmLabDeviceCenter
         Dim topRow As Integer = If(keepPosition, MessageView.TopRowIndex, 0)
         ShowLoading(MessageView, MessageGrid)
         Try
-            Dim table As DataTable = Await Task.Run(Function() LabAnalyzerMessageServices.LoadInbox(
-                                                        connText, actingUser, instrumentKey, statusFilter, searchText, fromUtc, toUtc))
+            Dim table As DataTable = Await Task.Run(Function() LabDeviceConfigurationService.ReadMessages(
+                                                        connText, actingUser, instrumentKey, statusFilter, searchText, fromUtc, toUtc, 500))
             ' Drop the result if the form has gone or another load started while this one ran.
             If Not IsLive() OrElse version <> inboxVersion Then Return
             MessageView.HideLoadingPanel()

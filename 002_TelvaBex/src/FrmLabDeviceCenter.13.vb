@@ -28,7 +28,7 @@ Partial Public Class FrmLabDeviceCenter
 
             ' Values are copied into locals so the background task does not read form fields.
             Dim connection = ConnectionString, caller = CurrentUser
-            Dim clinics = Await Task.Run(Function() FrmLabDevicesCenter.LoadClinics(connection, caller))
+            Dim clinics = Await Task.Run(Function() LabResultService.ReadDepartments(connection, caller))
             ' The form may have closed during the await; stop before touching controls.
             If Not IsLive() Then Exit Sub
 
@@ -123,7 +123,7 @@ Partial Public Class FrmLabDeviceCenter
         serviceLinesUtc = Date.UtcNow
         Try
             Dim connection = ConnectionString
-            Dim snapshot = Await Task.Run(Function() SilaMainDeviceClaimStore.Read(connection))
+            Dim snapshot = Await Task.Run(Function() SilaMainDeviceClaimRepository.Read(connection))
             If Not IsLive() Then Exit Function
             serviceMachine = If(snapshot.MachineName, "")
             serviceLines = LabDeviceListener.ExtractServiceLines(snapshot.WorkersJson)

@@ -163,13 +163,11 @@ Partial Public Class FrmLabDeviceCenter
             Dim isBarcodeOnly = LabAnalyzerFamily.UsesBarcodeOnly(familyKey)
 
             ' Collect the ports already in use before the new device is saved.
-            Dim takenPorts = Await Task.Run(Function() LabDeviceListener.GetInstruments(connString).
-                                                       Where(Function(inst) inst.Port > 0).
-                                                       Select(Function(inst) inst.Port).ToList())
+            Dim takenPorts = Await Task.Run(Function() LabDeviceConfigurationService.ReadUsedListenPorts(connString, userName, Environment.MachineName))
 
             ' Save the new device as a template.
             Dim createdId = Await RunWriteResultAsync(Function()
-                                                          Return LabDeviceListener.CreateTemplateDevice(connString, selectedClinicId,
+                                                          Return LabManualConfigurationService.AddInstrument(connString, userName, selectedClinicId,
                                                                                                         deviceName, manufacturer, serialNumber)
                                                       End Function)
             ' The device is already saved here; if the form has gone, only the screen update is

@@ -8,4 +8,8 @@ Partial Public Class FrmLabDeviceCenter
         Dim connected = LabDeviceListener.TryConnect(address, port, message)
         Return Tuple.Create(connected, message)
     End Function
+    ''' <summary>The result templates linked to the lab item the form was opened for, read in the given clinic.</summary>
+    Private Function FetchTemplateIds(connectionString As String, instrumentId As Long, clinicId As Long) As List(Of Long)
+        Return LabDeviceConfigurationService.ReadItemTemplateIds(connectionString, CurrentUser, clinicId, InitialItemID)
+    End Function
 End Class
