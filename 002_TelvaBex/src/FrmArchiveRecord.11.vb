@@ -92,7 +92,7 @@ Partial Public Class FrmArchiveRecord
             BtnRecordAudio.Visible = False
         Else
             Try
-                Dim sourceStore As VelratoArchiveFileStore = If(centerStore, SilaArchiveCenterRuntime.CreateStore())
+                Dim sourceStore As VelratoArchiveCenterStore = If(centerStore, SilaArchiveCenterRuntime.CreateStore())
                 Dim reference As VelratoArchiveFileRef = If(centerReference, New VelratoArchiveFileRef() With {.Storage = CType(archiveStore.StorageKind, SilaArchiveStorageKind), .DocumentID = TempDocumentID, .DocumentType = TempDocumentType, .SourceKey = ArchiveSourceKey})
                 Await Task.Run(Sub()
                                    ' Opening and immediately disposing the stream only tests read

@@ -239,10 +239,7 @@ Partial Public Class FrmCrmEditor
                         End If
                     Case Else
                         ' The account form opens only when an account is linked.
-                        If CLng(account.Tag) > 0 Then
-                            Dim accountForm As New FrmCrmAccount With {.accountId = CLng(account.Tag)}
-                            accountForm.Show(Me)
-                        End If
+                        If CLng(account.Tag) > 0 Then Call New FrmCrmAccount With {.accountId = CLng(account.Tag)}.Show(Me)
                 End Select
             End Sub
             Return account
