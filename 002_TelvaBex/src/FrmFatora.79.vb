@@ -45,15 +45,12 @@ Partial Public Class FrmFatora
         Dim costAsLastPurchase As Object = OBJ.ToDec(ProgDr("CostAsSarShra"), Nothing) <> 0
         Try
             cpr = Await Task.Run(Function() _
-                InventoryStockManyLib.PrepareManufacturingInventoryCostReval(
+                SilaInventoryValuationReplayService.Preview(
                     operationConnection,
                     operationInvoice,
                     operationSheet,
-                    SQLconSTR,
-                    currentOutputs,
-                    Nothing,
-                    Nothing,
-                    costAsLastPurchase))
+                    True,
+                    CBool(costAsLastPurchase)))
         Catch ex As Exception
             XtraMessageBox.Show(Me, ex.GetBaseException().Message, "لم تكتمل العملية على مذكرة التصنيع",
                                 MessageBoxButtons.OK, MessageBoxIcon.Warning)
