@@ -180,7 +180,8 @@ Partial Class FrmFatora
                 customDocumentNumber = Await Task(Of String).Run(Function() OBJ.ReserveExecutableOrderPathSerial(
                     flowLabel, documentType, OBJ.DocumentSerialPrefix))
             End If
-            Dim invoiceHeader = Await OBJ.AddInvoiceIdentityRowAsync(TblFatoraNo, "FatoraID", TelvaBexModule.OBJ.ToDec(User, Nothing), documentType, 0)
+            Dim saveCulture = CultureInfo.CurrentCulture, saveUiCulture = CultureInfo.CurrentUICulture, numberTable As String = TblFatoraNo, saveUser = CLng(TelvaBexModule.OBJ.ToDec(User, Nothing))
+            Dim invoiceHeader = Await Task.Run(Function() OBJ.InsertNewWithIdentityResult(saveCulture, saveUiCulture, flowLabel, "", numberTable, "FatoraID", saveUser, 0L, documentType, numberTable, "FatoraID"))
             If Not String.IsNullOrWhiteSpace(invoiceHeader.ErrorMessage) Then
                 Throw New InvalidOperationException(invoiceHeader.ErrorMessage)
             End If
