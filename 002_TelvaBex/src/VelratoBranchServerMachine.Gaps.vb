@@ -14,4 +14,40 @@ Partial Public NotInheritable Class VelratoBranchServerMachine
         End Try
     End Function
 
+    ' Stops offline work of the branch on this machine: its local copy entry leaves the company's
+    ' registry, this machine's profile is removed and «خدمات سيلا» is configured again so it no
+    ' longer refreshes the copy (its outcome is read by RemoveBackgroundTask). The local
+    ' database stays on disk. False when nothing is stored for the company or the entry or
+    ' profile could not be removed.
+    Friend Shared Function StopOffline(companyDatabase As String, removeRegistry As Func(Of String, Integer, Integer),
+                                       removeProfile As Action(Of String), reconfigureService As Func(Of Integer)) As Boolean
+        Dim profile = VelratoBranchProfileStore.TryLoad(companyDatabase)
+        If profile Is Nothing Then Return False
+        Try
+            removeRegistry(TelvaBexModule.OBJ.SQLconn.ConnectionString, profile.BranchID)
+            removeProfile(companyDatabase)
+        Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
+            Trace.WriteLine("Branch offline stop: " & ex.GetType().Name)
+            Return False
+        End Try
+        Try
+            _serviceReconfigured = reconfigureService()
+        Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
+            Trace.WriteLine("Branch offline stop, service: " & ex.GetType().Name)
+            _serviceReconfigured = -1
+        End Try
+        Return True
+    End Function
+
+    ' The outcome of configuring «خدمات سيلا» again in the last StopOffline: 0 when the service
+    ' dropped the copy's background refresh (or is not installed), otherwise the installer's code
+    ' (-1 when it could not run), so the user is told to configure the service by hand.
+    Private Shared _serviceReconfigured As Integer
+
+    Friend Shared Function RemoveBackgroundTask() As Integer
+        Dim code = _serviceReconfigured
+        _serviceReconfigured = 0
+        Return code
+    End Function
+
 End Class
