@@ -177,11 +177,11 @@ Partial Class FrmFatora
 
             If DocumentNo.Text.Trim() = "" Then
                 ' A serial is reserved only when the user left the number empty.
-                customDocumentNumber = Await Task(Of String).Run(Function() OBJ.ReserveExecutableOrderPathSerial(
-                    flowLabel, documentType, OBJ.DocumentSerialPrefix))
+                customDocumentNumber = Await Task(Of String).Run(Function() VelratoDocumentNumbering.TryAllocate(
+                    flowLabel, documentType))
             End If
-            Dim saveCulture = CultureInfo.CurrentCulture, saveUiCulture = CultureInfo.CurrentUICulture, numberTable As String = TblFatoraNo, saveUser = CLng(TelvaBexModule.OBJ.ToDec(User, Nothing))
-            Dim invoiceHeader = Await Task.Run(Function() OBJ.InsertNewWithIdentityResult(saveCulture, saveUiCulture, flowLabel, "", numberTable, "FatoraID", saveUser, 0L, documentType, numberTable, "FatoraID"))
+            Dim saveCulture = CultureInfo.CurrentCulture, saveUiCulture = CultureInfo.CurrentUICulture, numberTable As String = TblFatoraNo, headerUser = CLng(TelvaBexModule.OBJ.ToDec(User, Nothing))
+            Dim invoiceHeader = Await Task.Run(Function() OBJ.InsertNewWithIdentityResult(saveCulture, saveUiCulture, flowLabel, "", numberTable, "FatoraID", headerUser, 0L, documentType, numberTable, "FatoraID"))
             If Not String.IsNullOrWhiteSpace(invoiceHeader.ErrorMessage) Then
                 Throw New InvalidOperationException(invoiceHeader.ErrorMessage)
             End If

@@ -371,7 +371,8 @@ Partial Public Class FrmFatora
         If String.IsNullOrWhiteSpace(failure) Then
             Using BeginProgrammaticUpdate(False)
                 FatoraID.Text = header.Identity.ToString(Globalization.CultureInfo.InvariantCulture)
-                If DocumentNo.Text.Trim = "" Then DocumentNo.Text = FatoraID.Text
+                ' An empty number takes the book's prefixed serial when it has one, else the ID.
+                If DocumentNo.Text.Trim = "" Then DocumentNo.Text = If(VelratoDocumentNumbering.TryAllocate(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(DocumentType_Sheet, Nothing))), FatoraID.Text)
             End Using
             Dim context = CaptureFatoraJournalContext()
             Dim committed As DataRow = Nothing
