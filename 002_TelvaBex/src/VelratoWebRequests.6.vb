@@ -108,12 +108,17 @@ Partial Public NotInheritable Class SilaWebRequests
         RunAsWebUser(c, tx, user, user.ConnectionString, Sub()
                                                              ' Passes expected state 1, so the approval only
                                                              ' proceeds against a document that is still waiting.
-                                                             Dim result As VelratoInvoicePostingResult = VelratoManufacturingInvoicePosting.Approve(c, tx, ManufacturingRequest(c, tx, user, target, 1, -1, Snapshot(user, "approve"), Nothing), confirm)
-                                                             ' A Nothing result means the posting did not go
-                                                             ' through. The caller reports the document as
-                                                             ' awaiting approval and keeps its existing journal
-                                                             ' id.
-                                                             skipped = result Is Nothing
+                                                             Dim approve = ManufacturingRequest(c, tx, user, target, 1, 0, VelratoManufacturingWebPosting.DocumentSnapshot(c, tx, target.DocumentID, target.SheetID), Nothing)
+                                                             Dim preview = VelratoManufacturingWebPosting.Preview(c, tx, target.DocumentID, target.SheetID, True, approve.CostAsLastPurchase)
+                                                             approve.RevaluationPreviewToken = preview.Snapshot
+                                                             ' Preview warnings need the client's confirm; without
+                                                             ' it nothing is posted.
+                                                             Dim result As VelratoInvoicePostingResult = If(preview.Warnings.Count > 0 AndAlso Not confirm, Nothing, VelratoManufacturingWebPosting.Save(c, tx, approve))
+                                                             ' A Nothing result, or a save recorded for source
+                                                             ' review, means the posting did not go through. The
+                                                             ' caller reports the document as awaiting approval and
+                                                             ' keeps its existing journal id.
+                                                             skipped = result Is Nothing OrElse preview.NeedsSourceReview
                                                              If result IsNot Nothing Then qaidId = result.QaidID
                                                          End Sub, "WEB_MANUFACTURING_REJECTED")
         If skipped Then Return New Outcome() With {.SheetID = target.SheetID, .DocumentID = target.DocumentID, .DocumentNo = target.DocumentNo, .QaidID = target.QaidID, .Posted = False, .State = "awaiting_approval", .ResultCode = "WEB_MANUFACTURING_REVIEW"}
