@@ -70,7 +70,7 @@ Partial Public Class FrmOrderTracking
                 ' A per-iteration copy keeps each menu item bound to its own linked document.
                 Dim linkedLocal = link
                 Dim openLinkedItem As New DXMenuItem("فتح " & linkedLocal.Caption,
-                    Sub(sender2, e2) FrmOrderDocumentOptions.OpenLinkedDocument(linkedLocal, Nothing))
+                    Sub(sender2, e2) FrmFatora.OpenOrderWorkflowDocument(Me, linkedLocal.BookType, linkedLocal.SheetName, linkedLocal.SheetID, linkedLocal.FatoraID))
                 openLinkedItem.SvgImage = MenuSvg("OpenSvg")
                 e.Menu.Items.Add(openLinkedItem)
             Next
