@@ -46,8 +46,7 @@ Partial Public Class FrmArchiveRecord
         ' the gate, including on the early Returns.
         Try
             If generation <> thumbnailGeneration OrElse disposedArchive Then Return
-            image = Await Task.Run(Function() SilaArchiveStore.LoadThumbnail(centerStorePath, archiveDatabase, archiveId, row.Entry.IDNumber,
-                                                                             row.Entry.HasOriginal))
+            image = Await Task.Run(Function() ThumbnailOf(MaterializeOriginal(row.Entry)))
             If image Is Nothing OrElse generation <> thumbnailGeneration OrElse disposedArchive Then Return
 
             ' Type icons are shared between rows and must never be disposed here.

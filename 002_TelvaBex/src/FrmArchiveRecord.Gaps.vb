@@ -81,4 +81,13 @@ Partial Public Class FrmArchiveRecord
         Next
         Return LoadArchiveGroups()
     End Function
+
+    ''' <summary>The image at path scaled to fit the archive's thumbnail square with its proportions kept.</summary>
+    Private Shared Function ThumbnailOf(path As String) As Image
+        Using stream As New IO.MemoryStream(IO.File.ReadAllBytes(path)), source = Image.FromStream(stream)
+            Dim scale = Math.Min(SilaArchiveThumbnails.ThumbnailSize / source.Width, SilaArchiveThumbnails.ThumbnailSize / source.Height)
+            Return New Bitmap(source, Math.Max(1, CInt(source.Width * scale)), Math.Max(1, CInt(source.Height * scale)))
+        End Using
+    End Function
+
 End Class
