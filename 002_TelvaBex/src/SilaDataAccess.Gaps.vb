@@ -37,6 +37,43 @@ Partial Public Class SilaDataAccess
         row(column) = value
     End Sub
 
+    ' The invoice-line batch: every row, a legacy "Field=value, ..." list, goes into TblFatoraHaraka
+    ' in one transaction through the guarded line insert, so one refused or failed line leaves none
+    ' saved. A row naming another invoice or sheet is refused. "" means saved; otherwise the failure
+    ' text, and the cached schema is dropped so the next batch reads it again.
+    Friend Function InsertInvoiceLineRows(rows As IEnumerable(Of String), invoice As Long, sheet As Long) As String
+        Dim tableName = NormalizeSqlIdentifierPath("TblFatoraHaraka")
+        Dim quotedTable = QuoteSqlIdentifierPath(tableName)
+        Dim cacheKey = SQLconn.ConnectionString & vbNullChar & tableName.ToUpperInvariant()
+        Try
+            Dim schema = GetCachedLegacyInsertSchema(tableName, Threading.CancellationToken.None)
+            If schema Is Nothing OrElse schema.Rows.Count = 0 Then Throw New InvalidOperationException("تعذر قراءة بنية جدول الحفظ.")
+            Using conn As New SqlConnection(SQLconn.ConnectionString)
+                conn.Open()
+                Using table = CreateLegacyInsertTable(schema), transaction = conn.BeginTransaction()
+                    For Each text As String In rows
+                        Dim row = table.NewRow()
+                        ApplyFieldValues(row, ParseLegacyFieldValues(text))
+                        table.Rows.Add(row)
+                        If row.IsNull("FatoraID") OrElse row.IsNull("DocumentType") OrElse
+                           Convert.ToInt64(row("FatoraID"), Globalization.CultureInfo.InvariantCulture) <> invoice OrElse
+                           Convert.ToInt64(row("DocumentType"), Globalization.CultureInfo.InvariantCulture) <> sheet Then Return "FATORA_ID_MISMATCH"
+                        If Not TryInsertInvoiceLineWithGuard(quotedTable, schema, row, conn, transaction) Then
+                            Using command = CreateLegacyInsertCommand(quotedTable, schema, row, conn, transaction)
+                                command.ExecuteNonQuery()
+                            End Using
+                        End If
+                    Next
+                    transaction.Commit()
+                End Using
+            End Using
+            Return ""
+        Catch ex As Exception
+            RemoveCachedLegacyInsertSchema(cacheKey)
+            Return ex.Message
+        End Try
+    End Function
+
     Public Function GetDataTableAsync(ByVal query As String) As Task(Of DataTable)
         Return Task.Run(Function() GetDataTable(query))
     End Function
