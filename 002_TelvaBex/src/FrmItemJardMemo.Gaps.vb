@@ -128,4 +128,51 @@ Partial Public Class FrmItemJardMemo
             Convert.ToString(row("ItemName")).IndexOf(text, StringComparison.CurrentCultureIgnoreCase) >= 0
     End Function
 
+    ''' <summary>
+    ''' The count entry stands out: the counted-quantity column and the scan and count editors take a
+    ''' light tint of the theme's primary colour, with a readable text colour on it.
+    ''' </summary>
+    Private Sub ApplyEntryHighlight()
+        Dim tint As Color = VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, VelratoWorkspaceThemeHelper.PrimaryColor, 0.12F)
+        Dim text As Color = VelratoWorkspaceThemeHelper.GetTextColor(tint)
+        G_PhysicalKmia.AppearanceCell.BackColor = tint
+        G_PhysicalKmia.AppearanceCell.ForeColor = text
+        For Each editor As DevExpress.XtraEditors.TextEdit In {Txt_Barcode, PhysicalKmia}
+            editor.Properties.Appearance.BackColor = tint
+            editor.Properties.Appearance.ForeColor = text
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Each quick filter shows how many of the given rows it holds, e.g. "مجرود (12)". Nothing shows the
+    ''' plain captions. The plain caption is kept in AccessibleName the first time.
+    ''' </summary>
+    Private Sub UpdateFilterCaptions(rows As DataTable)
+        For Each button As DevExpress.XtraEditors.CheckButton In {FilterAll, FilterUncounted, FilterCounted, FilterShortage, FilterSurplus, FilterMatched, FilterMoved}
+            If String.IsNullOrEmpty(button.AccessibleName) Then button.AccessibleName = button.Text
+            If rows Is Nothing Then
+                button.Text = button.AccessibleName
+                Continue For
+            End If
+            Dim filter As String = button.Name.Substring("Filter".Length)
+            Dim count As Integer = rows.Rows.Cast(Of DataRow)().Count(Function(row) row.RowState <> DataRowState.Deleted AndAlso MatchesQuickFilter(row, filter))
+            button.Text = button.AccessibleName & " (" & count.ToString(Globalization.CultureInfo.CurrentCulture) & ")"
+        Next
+    End Sub
+
+    ''' <summary>The quick-filter rule of the grid's row filter, for one row.</summary>
+    Private Shared Function MatchesQuickFilter(row As DataRow, filter As String) As Boolean
+        Dim counted As Boolean = Dec(row, "JardDone") = 1
+        Dim diff As Decimal = Dec(row, "DiffUnit")
+        Select Case filter
+            Case "Uncounted" : Return Not counted
+            Case "Counted" : Return counted
+            Case "Shortage" : Return counted AndAlso diff < 0
+            Case "Surplus" : Return counted AndAlso diff > 0
+            Case "Matched" : Return counted AndAlso diff = 0
+            Case "Moved" : Return Dec(row, "MovementAfterCount") <> 0
+            Case Else : Return True
+        End Select
+    End Function
+
 End Class

@@ -37,7 +37,7 @@ Partial Public Class FrmTree
 			report.reciver_number = ""
 			' The preview can check this at any time. It is true only while the chart identity and
 			' print version still match the values captured for this document.
-			report.PublicationScope = Function() ChartOutputIdentity() = printDocument.CaptureIdentity AndAlso _chartPrintVersion = printDocument.CaptureVersion
+			report.PublicationScope = Function() ChartOutputIdentity() = printDocument.Identity AndAlso _chartPrintVersion = printDocument.Version
 			Dim refreshReport As New EventHandler(
 				Sub(_s, _e) report.RefreshConsultationCommandState()
 			)

@@ -233,6 +233,27 @@ WHERE JardSessionID=@session_id AND ISNULL(Del,0)=1",
         Return CType(SafeDec(dt.Rows(0)(0)), Long)
     End Function
 
+    ''' <summary>
+    ''' Finds the memo the count screen opens for a movement. With a movement (fatoraId), the memo
+    ''' linked to it in sheetId (0 = any sheet) is looked up and the access rules of the screen apply:
+    ''' False when there is none; otherwise sheetId takes the memo's own sheet, so the caller can
+    ''' re-read it when that differs from the sheet it asked for. Without a movement nothing is looked
+    ''' up here and the result is True: the screen's own latest-draft lookup opens the draft of the
+    ''' store for the open date.
+    ''' </summary>
+    Public Shared Function OpenDefaultDraft(storeId As Long, openDate As Date, ByRef fatoraId As Long, ByRef sheetId As Long) As Boolean
+        If fatoraId <= 0 Then Return True
+        EnsureSchema()
+        Dim sessionId As Long = FindSessionByFatoraForScreen(fatoraId, sheetId)
+        If sessionId <= 0 Then Return False
+        EnsureSessionReadAccess(sessionId)
+        Dim table As DataTable = ExecuteDataTable("SELECT SheetID FROM dbo.TblItemJardMemo WHERE JardSessionID=@session_id",
+            New SqlParameter("@session_id", SqlDbType.BigInt) With {.Value = sessionId})
+        If table.Rows.Count = 0 Then Return False
+        sheetId = CType(SafeDec(table.Rows(0)("SheetID")), Long)
+        Return True
+    End Function
+
     Public Shared Function HasBlockingErrorsBesidesUncounted(ByVal result As SilaItemJardMemoReadinessResult) As Boolean
         ' A missing result counts as blocking. Uncounted lines do not block on their own, but at
         ' least one line must be counted.

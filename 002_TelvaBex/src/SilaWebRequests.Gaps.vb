@@ -65,4 +65,32 @@ Partial Public NotInheritable Class SilaWebRequests
         Return CountOf(c, tx, "SELECT COUNT(*) FROM dbo.TblGroupAndSheet g WHERE g.SheetID=@s AND g.GroupNo IN(SELECT u.GroupNo FROM dbo.TblUser u WHERE u.UserNo=@u AND ISNULL(u.GroupNo,0)>0 UNION SELECT r.GroupNo FROM dbo.TblUserSecurityRole r WHERE r.UserNo=@u)",
                        "@s", sheetId, "@u", user.UserNo) = 0
     End Function
+
+    ''' <summary>
+    ''' The journal of a reservation receipt, as the desktop reservation form posts it: the cash box
+    ''' debited with the amount, the allowed-discount account debited with a discount, the union and
+    ''' municipality shares credited (always, even at zero), the driver's dues credited when driver
+    ''' cost is on (to the credit account for a worker driver, else the sheet's driver account), and the
+    ''' credit account credited with a discount. Each line is a "Field=value, ..." text for the fast
+    ''' save; its QaidID is filled in at insert time.
+    ''' </summary>
+    Private Shared Function ReservationJournalLines(request As VelratoReceiptFastSaveRequest, esalText As String, documentNo As String,
+        sheetId As Long, cashBoxId As Long, costCenterId As Decimal, dimensionTags As String, amount As Decimal, note As String,
+        currencyId As Long, discount As Decimal, discountTreeId As Long, sheetName As String,
+        naqabaTreeId As Long, naqabaAmount As Decimal, baladyTreeId As Long, baladyAmount As Decimal,
+        driverCost As Boolean, driverIsWorker As Boolean, accountId As Long, driverTreeId As Long, driverAmount As Decimal) As List(Of String)
+        If request Is Nothing Then Throw New InvalidOperationException("WEB_POSTING_CONTEXT")
+        Dim discountNote As String = "خصم من [ " & sheetName & " ] رقم: " & esalText
+        Dim line = Function(treeId As Long, debit As Decimal, credit As Decimal, lineNote As String) _
+            "QaidID=0, DocumentType=" & sheetId & ", DocumentID=" & esalText & ", TreeID=" & treeId & ", TreeCostID=" & costCenterId & If(dimensionTags, "") &
+            ", Currma=" & debit & ", Currda=" & credit & ", ma=" & debit & ", da=" & credit &
+            ", DocumentWait=0, Note=" & lineNote & ", CurrID=" & currencyId & ", CurrSarf=1, Del=0 "
+        Dim lines As New List(Of String) From {line(cashBoxId, amount, 0D, note)}
+        If discount <> 0D Then lines.Add(line(discountTreeId, discount, 0D, discountNote))
+        lines.Add(line(naqabaTreeId, 0D, naqabaAmount, "عوائد النقابة في إيصال حجز رقم: " & documentNo))
+        lines.Add(line(baladyTreeId, 0D, baladyAmount, "عوائد البلدي في إيصال حجز رقم: " & documentNo))
+        If driverCost Then lines.Add(line(If(driverIsWorker, accountId, driverTreeId), 0D, driverAmount, "مستحقات السائق في إيصال حجز رقم: " & documentNo))
+        If discount <> 0D Then lines.Add(line(accountId, 0D, discount, discountNote))
+        Return lines
+    End Function
 End Class

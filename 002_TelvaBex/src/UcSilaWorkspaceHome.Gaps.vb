@@ -18,4 +18,28 @@ Partial Public Class UcSilaWorkspaceHome
         LayoutAppsSurface()
         Update()
     End Function
+
+    ''' <summary>
+    ''' Reads the My Day summary of the allowed modules in the background and shows it, unless a
+    ''' newer load was queued, the session changed or the control went away meanwhile. A cancelled or
+    ''' failed read keeps the card as it was and marks it for the next load.
+    ''' </summary>
+    Private Async Sub LoadMyDayAsync(loadVersion As Integer, sessionKey As String, cancellation As CancellationToken)
+        Dim allowedKeys As New List(Of String)(_myDayAllowedKeys)
+        Dim table As DataTable
+        Try
+            table = Await SilaWorkspaceHomeSummaryDataService.LoadAsync(allowedKeys, cancellation)
+        Catch ex As Exception
+            If Not TypeOf ex Is OperationCanceledException Then
+                _myDayDirty = True
+                Trace.WriteLine("My Day load failed: " & ex.GetType().Name)
+            End If
+            Return
+        End Try
+        If cancellation.IsCancellationRequested OrElse IsDisposed OrElse Disposing OrElse loadVersion <> _myDayLoadVersion OrElse
+           Not String.Equals(sessionKey, VelratoSessionContext.Current.CacheKey, StringComparison.Ordinal) Then Return
+        _myDayDocumentRows = ParseMyDayRows(table)
+        _myDayLoadedUtc = Date.UtcNow
+        RebindMyDay()
+    End Sub
 End Class

@@ -286,7 +286,12 @@ Partial Public NotInheritable Class SilaWebRequests
         dimensionTags = SilaDimensionTags.QaidFragment(If(dims.ProjectID > 0, CObj(dims.ProjectID), ""), If(dims.BranchID > 0, CObj(dims.BranchID), ""), If(dims.ProjectItemID > 0, CObj(dims.ProjectItemID), ""))
         FastSaveRequest = Nothing
         costCenterValue = CDec(tree2Cost)
-        Dim gridRequest As Func(Of String, String, List(Of String)) = AddressOf WebJournal.GridLines
+        Dim gridRequest As Func(Of String, String, List(Of String)) =
+            Function(first As String, second As String) ReservationJournalLines(
+                FastSaveRequest, first, second, sheetID, tree1, costCenterValue, dimensionTags,
+                paymentTax, note, EsalCurrency, discount, discountTree, sheetName,
+                naqabaNisbaID, naqaba, baladyNisbaID, balady, driverCost,
+                useJarjari, tree2, driverNisbaID, driver)
         FastSaveRequest = New VelratoReceiptFastSaveRequest With {
             .ConnectionString = connectionString,
             .Culture = CultureInfo.InvariantCulture,

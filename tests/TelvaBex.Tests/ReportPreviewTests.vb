@@ -21,3 +21,18 @@ Public Class ReportPreviewTests
         End Using
     End Sub
 End Class
+
+Public Class ReportPublicationScopeTests
+    <Fact>
+    Public Sub ReportPreviewHidesPublishingOnceItsScopeNoLongerHolds()
+        Dim current As Boolean = True
+        Using report As New FrmReport(), printing As New DevExpress.XtraPrinting.PrintingSystem()
+            report.Controls.OfType(Of DevExpress.XtraPrinting.Preview.DocumentViewer)().Single().DocumentSource = printing
+            report.PublicationScope = Function() current
+            Assert.Equal(DevExpress.XtraPrinting.CommandVisibility.All, printing.GetCommandVisibility(DevExpress.XtraPrinting.PrintingSystemCommand.Print))
+            current = False
+            report.RefreshConsultationCommandState()
+            Assert.Equal(DevExpress.XtraPrinting.CommandVisibility.None, printing.GetCommandVisibility(DevExpress.XtraPrinting.PrintingSystemCommand.ExportFile))
+        End Using
+    End Sub
+End Class

@@ -93,6 +93,10 @@ namespace DevExpress.XtraPrinting
         internal List<ICommandHandler> CommandHandlers { get; } = new List<ICommandHandler>();
         public void AddCommandHandler(ICommandHandler handler) { if (handler != null && !CommandHandlers.Contains(handler)) CommandHandlers.Add(handler); }
         public void RemoveCommandHandler(ICommandHandler handler) { CommandHandlers.Remove(handler); }
+        private readonly Dictionary<PrintingSystemCommand, CommandVisibility> commandVisibility = new Dictionary<PrintingSystemCommand, CommandVisibility>();
+        /// <summary>Kept per command; a command never set is visible everywhere.</summary>
+        public void SetCommandVisibility(PrintingSystemCommand[] commands, CommandVisibility visibility) { foreach (var c in commands) commandVisibility[c] = visibility; }
+        public CommandVisibility GetCommandVisibility(PrintingSystemCommand command) => commandVisibility.TryGetValue(command, out var v) ? v : CommandVisibility.All;
         public event EventHandler AfterBuildPages;
         public event EventHandler<ExceptionEventArgs> CreateDocumentException;
 
