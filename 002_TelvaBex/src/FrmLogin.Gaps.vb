@@ -167,4 +167,45 @@ Partial Public Class FrmLogin
     Friend Shared Sub ReplaceDbNullValues(dt As DataTable)
         SilaTelegramAuthService.ReplaceDbNullValues(dt)
     End Sub
+    ''' <summary>
+    ''' Update over the network (AllowLocalUpdate): a newer build staged in the sharing folder's
+    ''' "TelvaBex-Update" is copied into this program's own update folder and installed as the
+    ''' company screen installs a downloaded one; the program restarts when its executable was
+    ''' replaced. The main server and a machine set to skip updates are left as they are, and any
+    ''' failure is only traced so the login still opens.
+    ''' </summary>
+    Private Sub Install_Local_Update()
+        Try
+            If My.Settings.IsMainServer OrElse My.Settings.SkipUpdate OrElse String.IsNullOrWhiteSpace(Convert.ToString(SharingPath)) Then Return
+            Dim sourceRoot = IO.Path.Combine(Convert.ToString(SharingPath).Trim(), "TelvaBex-Update")
+            Dim sourceExe = IO.Path.Combine(sourceRoot, "TelvaBex.exe")
+            If Not IO.File.Exists(sourceExe) Then Return
+            Dim offered As Version = Nothing, current As Version = Nothing
+            ' Only a strictly newer build is taken.
+            If Not Version.TryParse(FileVersionInfo.GetVersionInfo(sourceExe).FileVersion, offered) OrElse
+               Not Version.TryParse(TelvaBexVersion, current) OrElse offered.CompareTo(current) <= 0 Then Return
+            Dim applicationRoot = IO.Path.GetFullPath(Application.StartupPath)
+            Dim updateRoot = IO.Path.Combine(applicationRoot, "TelvaBex-Update")
+            If IO.Directory.Exists(updateRoot) Then IO.Directory.Delete(updateRoot, True)
+            For Each sourceFile In IO.Directory.GetFiles(sourceRoot, "*", IO.SearchOption.AllDirectories)
+                Dim target = IO.Path.Combine(updateRoot, sourceFile.Substring(sourceRoot.Length).TrimStart(IO.Path.DirectorySeparatorChar, IO.Path.AltDirectorySeparatorChar))
+                IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(target))
+                IO.File.Copy(sourceFile, target, True)
+            Next
+            Dim updateResult = SilaDirectUpdateInstaller.TryApply(applicationRoot, updateRoot, Sub(message) Trace.TraceInformation("LOCAL_UPDATE " & message))
+            If updateResult Is Nothing OrElse (Not updateResult.ExecutableInstalled AndAlso updateResult.FilesApplied = 0) Then
+                Trace.TraceWarning("LOCAL_UPDATE NOT_APPLIED")
+                Return
+            End If
+            Try
+                IO.Directory.Delete(updateRoot, True)
+            Catch ex As Exception
+                Trace.TraceWarning("LOCAL_UPDATE FOLDER_CLEANUP_SKIPPED " & ex.GetType().Name)
+            End Try
+            If updateResult.ExecutableInstalled Then Application.Restart()
+        Catch ex As Exception
+            Trace.TraceWarning("LOCAL_UPDATE SKIPPED " & ex.GetType().Name)
+        End Try
+    End Sub
+
 End Class

@@ -6,4 +6,9 @@ Partial Public Class FrmWhatsAppCenter
         Return _runtime.Enqueue(archiveFile.RequestId, _archiveRecipient, _archiveMessage, "Archive", archiveFile.SourceId, Nothing, Nothing, archiveFile.BuildAttachment(), accountIdValue)
     End Function
 
+    ''' <summary>Asks the session whether the (normalized) number is on WhatsApp; the check ends when the form closes.</summary>
+    Private Function VerifyCurrentPhoneAsync(recipientE164 As String) As Task(Of SilaWhatsAppPhoneVerificationResult)
+        Return _runtime.CheckWhatsAppPhoneAsync(recipientE164, _uiCancellation.Token)
+    End Function
+
 End Class

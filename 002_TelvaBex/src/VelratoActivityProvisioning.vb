@@ -196,8 +196,8 @@ Public NotInheritable Class VelratoActivityProvisioning
 
         Dim plan = VelratoOrderWorkflowSetupService.Propose(connectionString)
         Dim production = plan.Books.FirstOrDefault(Function(book) book.IsProductionBook)
-        ' A missing candidate, or one whose Action is None, creates nothing.
-        If production Is Nothing OrElse production.Action = VelratoOrderWorkflowSetupService.BookAction.None Then
+        ' A missing candidate creates nothing.
+        If production Is Nothing Then
             result.Skipped.Add("لا مرشح آمن")
             result.StatusLine = "لا يوجد دفتر «إذن استلام» في الشركة؛ أنشئه من «الدفاتر» ثم اختر «دفتر استلام الإنتاج» في «إعدادات النظام»."
             Return result

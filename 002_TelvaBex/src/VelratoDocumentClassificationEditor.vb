@@ -158,6 +158,12 @@ Public Class VelratoDocumentClassificationEditor
         Level = committed
     End Sub
 
+    ''' <summary>Returns the button to its normal state after a menu elsewhere closes: a shown note is hidden and the focus leaves the button.</summary>
+    Public Sub FocusNormal()
+        NoteTips.HideHint()
+        If LevelButton.Focused AndAlso Parent IsNot Nothing Then Parent.SelectNextControl(Me, True, True, True, True)
+    End Sub
+
     ''' <summary>يسقط اختياراً معلقاً بلا كتابته.</summary>
     Public Sub DropPending()
         CommitTimer.Stop()

@@ -161,6 +161,7 @@ namespace DevExpress.XtraEditors
         public object this[int index] { get => owner.BaseItems[index]; set => owner.BaseItems[index] = value; }
         public int Add(object item) { int i = owner.BaseItems.Add(item); owner.SyncCheck(i); return i; }
         public int Add(object value, bool isChecked) => Add(new CheckedListBoxItem(value, isChecked));
+        public int Add(object value, CheckState state) => Add(new CheckedListBoxItem(value, state));
         public int Add(object value, string description) => Add(new CheckedListBoxItem(value, description));
         public int Add(object value, string description, CheckState state, bool enabled) => Add(new CheckedListBoxItem(value, description, state, enabled));
         public void AddRange(object[] items) { foreach (var i in items) Add(i); }
