@@ -233,4 +233,19 @@ Partial Public Class FrmMain
     Private Sub BarRoomHaraka_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarRoomHaraka.ItemClick
         ShowWorkspaceAwareForm(New FrmRoomHajeHaraka(), Me)
     End Sub
+    ''' <summary>Fingerprint of the view modules at the last sidebar residency pass.</summary>
+    Private _sidebarLastResidencyFingerprint As String = String.Empty
+    ''' <summary>Set when a sidebar residency pass was applied, so later passes can be skipped.</summary>
+    Private Skip_Sidebar As Boolean
+
+    ''' <summary>
+    ''' The resident view modules (retained module forms that keep a persistent view), oldest use
+    ''' first, as one text: it changes whenever such a module opens, closes or is used again.
+    ''' </summary>
+    Private Function ViewModuleFingerprint() As String
+        Return String.Join("|", _workspaceNavigationService.GetRetainedModules().
+            Where(Function(moduleForm) TypeOf moduleForm Is ISilaWorkspacePersistentViewModule AndAlso DirectCast(moduleForm, ISilaWorkspacePersistentViewModule).HasPersistentView).
+            Select(Function(moduleForm) If(TryCast(moduleForm, ISilaWorkspaceModuleRoot)?.ModuleDefinition?.Key, moduleForm.Name)))
+    End Function
+
 End Class
