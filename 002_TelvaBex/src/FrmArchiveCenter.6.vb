@@ -135,7 +135,7 @@ Partial Public Class FrmArchiveCenter
                         End If
                         VelratoArchiveMediaProcessor.FilesInFolder(item).ToList().ForEach(AddressOf staging.Add)
                         Return staging.Paths
-                    End Function).ToArray()
+                    End Function).Distinct().ToArray()
                 End Function)
                 If paths.Length = 0 Then Throw New InvalidOperationException("المجلدات والروابط ليست ملفات قابلة للإضافة.")
                 If unavailable.Count > 0 Then XtraMessageBox.Show(Me, "تم الاحتفاظ بالملفات المتاحة. تعذرت إضافة:" & vbCrLf & String.Join(vbCrLf, unavailable), "إضافة الملفات")

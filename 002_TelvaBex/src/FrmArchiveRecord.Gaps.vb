@@ -90,4 +90,35 @@ Partial Public Class FrmArchiveRecord
         End Using
     End Function
 
+    ''' <summary>
+    ''' Stages the files the archive centre hands over (a file list) as pending entries of this
+    ''' record, in the folder being filtered, and names this record's archive as their target; the
+    ''' centre's store saves them (Import). The list is read back once that import has run.
+    ''' </summary>
+    Public Function BuildRequest(data As IDataObject) As VelratoArchiveImportRequest
+        EnsureContext(True)
+        Dim group = VelratoArchiveGroups.Normalize(AddTargetFolder())
+        Dim request As New VelratoArchiveImportRequest With {.Target = centerReference, .SourceKey = ArchiveSourceKey, .Staging = staging}
+        If data IsNot Nothing AndAlso data.GetDataPresent(DataFormats.FileDrop) Then
+            For Each source In CType(data.GetData(DataFormats.FileDrop), String())
+                request.Entries.Add(staging.Capture(source, group))
+            Next
+        End If
+        For Each entry In request.Entries : entries.Add(entry) : Next
+        ApplyFilter()
+        ' Posted to the message loop, so the refresh runs after the import that takes this request.
+        If IsHandleCreated Then BeginInvoke(New Action(Sub() RefreshClicked(Nothing, EventArgs.Empty)))
+        Return request
+    End Function
+
+    ''' <summary>
+    ''' The program's own licence files (UserLic.dll, SilaJson.data or VelratoJson.data and their
+    ''' reset-pending marks), should one have been archived: the archive centre never lists them, so
+    ''' licence material is not previewed, exported or shared from there.
+    ''' </summary>
+    Private Shared Function IsLicenseDocument(entry As SilaArchiveEntry) As Boolean
+        Dim name = If(entry.FileName, "")
+        Return {"UserLic.dll", "SilaJson.data", "VelratoJson.data"}.Any(Function(prefix) name.StartsWith(prefix, StringComparison.OrdinalIgnoreCase))
+    End Function
+
 End Class

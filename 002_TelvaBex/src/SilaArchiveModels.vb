@@ -4,7 +4,7 @@ Imports System.IO
 ''' <summary>
 ''' مجلد العمل داخل فهرس %TEMP%\SilaArchive\&lt;جلسة عشوائية&gt; (يُنظف عند الإغلاق).
 ''' </summary>
-Public NotInheritable Class SilaArchiveStaging
+Partial Public NotInheritable Class SilaArchiveStaging
     Implements IDisposable
 
     Public ReadOnly Property Root As String

@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports System.IO
 
 ''' <summary>The sole server-authorized archive access boundary.</summary>
-Public Class VelratoArchiveCenterStore
+Partial Public Class VelratoArchiveCenterStore
     Public ReadOnly ConnectionString As String
     Public ReadOnly UserID As Long
     Private ReadOnly licensing As Func(Of String, Boolean)
