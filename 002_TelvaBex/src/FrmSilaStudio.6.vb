@@ -1,4 +1,4 @@
-Imports System.Globalization
+﻿Imports System.Globalization
 Imports DevExpress.XtraEditors
 Imports Newtonsoft.Json.Linq
 
@@ -160,11 +160,7 @@ Partial Public Class FrmSilaStudio
         Dim conn = context
         Dim restored = Await Task.Run(
             Function() As JObject
-                Return SilaReportStudioSql.LoadJObject(ReportDocumentJoin(
-                    "receipt_report_revision SET receipt_title = d.receipt_title, receipt_notes = d.receipt_notes, receipt_definition_json = d.receipt_definition_json, receipt_revision = @receipt_revision WHERE receipt_revision.receipt_report_id = @report AND receipt_revision.receipt_system_number = @system_number AND receipt_revision.receipt_branch_number = @branch_number",
-                    "rev.receipt_title, rev.receipt_notes, rev.receipt_definition_json, @receipt_revision",
-                    "d.receipt_title , rev.receipt_definition_json receipt_definition_json",
-                    identity), conn)
+                Return SilaReportStudioRepository.Execute(conn, "restore", identity)
             End Function)
         ' A closed form skips loading the restored definition.
         If Me.IsDisposed Then Return
