@@ -194,7 +194,7 @@ Partial Public Class FrmFatora
             }
             Dim res As VelratoOrderCreateResult = Await Task.Run(
                 Function() VelratoOrderDocumentFactory.CreateOrFetch(
-                    connStr, OrderWfSheet, OrderWfDocument, request,
+                    connStr, sheet, doc, request,
                     actor:=actor, branchScope:=branchScope))
             Me.UseWaitCursor = False
             If Not res.Created Then

@@ -24,7 +24,7 @@ Partial Public Class FrmFatora
 
         Try
             Await Task.Run(Sub()
-                               Dim source = VelratoOrderDocumentFactory.ReadSourceOrder(connString, ownerId, sourceType, sourceFatoraId)
+                               Dim source = VelratoOrderDocumentFactory.ReadSourceOrder(connString, sourceType, sourceFatoraId)
                                sourceDocType = source.SourceDocType
                                currentBillingPolicy = source.BillingPolicy
                                currentLinkStopStockAccounting = source.LinkStopStockAccounting
@@ -69,7 +69,7 @@ Partial Public Class FrmFatora
             Dim targets = Await Task.Run(Function()
                                              sources = VelratoOrderDocumentFactory.ReadSourcesForBill(connString, sourceType, sourceFatoraId,
                                                                                                    sourceDocType, usesStopStock)
-                                             Return VelratoOrderDocumentFactory.DiscoverTargetBooks(targetDocType, branchScopeCondition)
+                                             Return VelratoOrderDocumentFactory.DiscoverTargetBooks(connString, targetDocType, ownerId, usesStopStock, branchScopeCondition)
                                          End Function)
             Cursor.Current = Cursors.Default
             ' A Nothing result from ReadSourcesForBill does not stop here. Only a result with
@@ -105,7 +105,7 @@ Partial Public Class FrmFatora
                 .Basis = basis,
                 .TargetSheetID = target.SheetID
             }
-            Dim result = Await Task.Run(Function() VelratoOrderDocumentFactory.CreateDocument(request))
+            Dim result = Await Task.Run(Function() VelratoOrderDocumentFactory.CreateOrFetch(connString, sourceType, sourceFatoraId, request, ownerId, branchScopeCondition))
             Cursor.Current = Cursors.Default
             If result.Created Then
                 OpenOrderWorkflowDocument(owner, target.BookType, target.SheetName,
@@ -198,7 +198,7 @@ Partial Public Class FrmFatora
         ' Only purchase documents pass their on-screen lines to the evaluation.
         Dim screenLines = If(isPurchase, OrderWfScreenLines(), Nothing)
         Dim link As SilaDocumentLinkInfo = Nothing
-        Dim evaluation As SilaPurchaseMatchEvaluation = Nothing
+        Dim evaluation As VelratoPurchaseMatchResult = Nothing
         Dim planCanRaiseReceived As Boolean
         Dim hasExceed As Boolean
         Try

@@ -1148,7 +1148,7 @@ Partial Public Class FrmFatora
                             vno = $"{vno}{vbCrLf}{If(suspendOutcome.PreservedApprovedState, "بقي اعتماد الفاتورة وقيدها السابق دون تغيير؛ لم يُرحّل الاستبدال الفاشل.", "أُعيدت الفاتورة إلى مسودة؛ راجع السبب ثم أعد اعتمادها.")}"
                             ' ShowRefusal is run on the form's thread. Unlike the other UI calls
                             ' here, an exception from it is caught below and added to vno.
-                            vns.Invoke(New z(AddressOf suspendOutcome.ShowRefusal))
+                            vns.Invoke(New z(AddressOf ShowRefusal))
 
                         End If
                     Catch suspendFailure As Exception

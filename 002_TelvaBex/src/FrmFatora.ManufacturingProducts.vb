@@ -255,7 +255,7 @@ Partial Public Class FrmFatora
                     If Not ManufacturingBatchContextCurrent(readVersion, connectionString, outputId, documentType) Then Return
                     ' Lookups are built off the UI thread. The context is checked again before
                     ' they are applied.
-                    Dim lookups = Await Task.Run(Function() Tuple.Create(changedDocument.StockEffects, changedDocument.CostAllocations))
+                    Dim lookups = Await Task.Run(Function() ReadManufacturingOutputNames(connectionString, changedDocument.Outputs))
                     If Not ManufacturingBatchContextCurrent(readVersion, connectionString, outputId, documentType) Then Return
                     ApplyManufacturingBatchDocument(changedDocument, connectionString, outputId, documentType, lookups.Item1, lookups.Item2)
                     ' Merge newly derived template expenses

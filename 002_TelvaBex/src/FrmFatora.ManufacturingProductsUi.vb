@@ -390,15 +390,15 @@ Partial Public Class FrmFatora
             ' own dictionaries.
             Dim unitNames = New Dictionary(Of Long, String)(_manufacturingUnitNames)
             Dim storeNames = New Dictionary(Of Long, String)(_manufacturingStoreNames)
-            Dim snapshot As String = Nothing
-            Dim anchor As Tuple(Of Long, Long) = Nothing
-            Me.RunPostingOffUiThread(Of Boolean)(Function() SilaManufacturingBatchService.ReadDraftState(connection, invoice, sheet, unitNames, storeNames, snapshot, anchor), "جارٍ التحميل…")
+            Dim draft As VelratoManufacturingBatchDocument = Nothing
+            Dim names As Tuple(Of Dictionary(Of Long, String), Dictionary(Of Long, String)) = Nothing
+            Me.RunPostingOffUiThread(Of Boolean)(Function() SilaManufacturingBatchService.ReadDraftState(connection, invoice, sheet, unitNames, storeNames, draft, names), "جارٍ التحميل…")
             ' An invoice, sheet, connection or form-type change during the read aborts approval
             ' rather than applying a snapshot for another document.
             If Not ManufacturingBatchContextCurrent(readVersion, connection, invoice, sheet) Then Throw New InvalidOperationException("تغير سياق مذكرة التصنيع أثناء قراءة المسودة. أعد تحميلها قبل الاعتماد.")
-            ' If the read leaves anchor as Nothing, the dereference throws and ends up in the
+            ' If the read leaves names as Nothing, the dereference throws and ends up in the
             ' failure path below.
-            ApplyManufacturingBatchDocument(snapshot, connection, invoice, sheet, anchor.Item1, anchor.Item2)
+            ApplyManufacturingBatchDocument(draft, connection, invoice, sheet, names.Item1, names.Item2)
         Catch ex As Exception
             ' Failure state is recorded only when this read is still current, so a stale failure
             ' never overwrites a newer document's status.

@@ -13,6 +13,9 @@ Public Class FrmPurchaseVarianceAccept
         Accept = 1
         Hold = 2
         ViewOnly = 3
+        ' A billed quantity beyond its order outside the tolerance, for a user who cannot accept it:
+        ' the invoice can only be saved held awaiting approval.
+        Override = 4
     End Enum
 
     ''' <summary>السبب الذي كتبه المستخدم بعد تهذيبه من مسافات الحافات.</summary>
@@ -54,7 +57,7 @@ Public Class FrmPurchaseVarianceAccept
         LinesGroup.Text = "الفروق لكل سطر — نسبة السماح: " & _tolerance.ToString("0.##", CultureInfo.InvariantCulture) & " في المئة"
 
         BtnAccept.Visible = (_mode = Mode.Accept)
-        BtnHold.Visible = (_mode = Mode.Hold)
+        BtnHold.Visible = (_mode = Mode.Hold OrElse _mode = Mode.Override)
         ' In ViewOnly both action buttons and the reason box are hidden, leaving only Cancel.
         ReasonGroup.Visible = Not _mode = Mode.ViewOnly
         Select Case _mode
@@ -62,6 +65,8 @@ Public Class FrmPurchaseVarianceAccept
                 StatusLabel.Text = If(_awaiting,
                                       "هذه الفاتورة بانتظار اعتماد الفرق. اكتب سبب قبول الفرق ثم «قبول الفرق واعتماد الفاتورة».",
                                       "اكتب سبب قبول الفرق ثم «قبول الفرق واعتماد الفاتورة».")
+            Case Mode.Override
+                StatusLabel.Text = "الكمية المفوترة تتجاوز كمية الأمر خارج نسبة السماح ولا تملك «قبول فروق الشراء»: اكتب السبب واحفظ الفاتورة بانتظار اعتماد الفرق."
             Case Mode.Hold
                 StatusLabel.Text = "لا تملك «قبول فروق الشراء»: اكتب السبب واحفظ الفاتورة بانتظار اعتماد الفرق؛ يعتمدها من يملك الصلاحية."
             Case Else

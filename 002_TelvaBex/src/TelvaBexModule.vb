@@ -1668,4 +1668,12 @@ ORDER BY e.emp_code;
         Await QueueTreeCurrSarfForConnection(SelectedTreeID, OBJ.SQLconn.ConnectionString)
     End Function
 
+    ' The branch condition (" AND ...", or empty) an admission lookup on Vw_AdmissionNo appends:
+    ' the admissions of the branches the user may see, built by the shared document-branch scope
+    ' from numeric branch ids only. A company whose admissions carry no BranchID gets no filter.
+    Public Function AdmHospitalBranchFilterAndClause() As String
+        If Not MedicalClinicalSql.ColumnExists("Vw_AdmissionNo", "BranchID") Then Return ""
+        Return VelratoBranchScope.DocumentCondition("BranchID")
+    End Function
+
 End Module

@@ -1,0 +1,19 @@
+Partial Public Class FrmFatora
+
+    Partial Friend NotInheritable Class azy
+        ' An override account (vmh) took a leg of the journal, so the balance line is read again,
+        ' as vnx does, while the form still shows this journal's invoice; it also covers an invoice
+        ' whose own account is 0, for which vnx does not run.
+        Friend Sub vny()
+            If vns.IsFatoraJournalContextCurrent(vlg) Then vns.TreeMelsavel.Text = vns.InvoiceBranchBalanceText()
+        End Sub
+
+        ' Shows the refusal collected in vno, with the suspension's outcome, once a queued posting
+        ' was not committed, the way an unqueued posting's refusal is shown.
+        Friend Sub ShowRefusal()
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(vno, New InvalidOperationException(vno), "FrmFatora.SaveTblQaid_FireAndForget",
+                                                           vns, vno, MessageBoxIcon.Exclamation, "")
+        End Sub
+    End Class
+
+End Class
