@@ -47,9 +47,9 @@ Partial Public Class FrmItem
                    CT("UPDATE dbo.TblItem SET ItemID=ItemID WHERE ItemID=@itm", liveConnection, transaction, New SqlParameter("@itm", SqlDbType.BigInt) With {.Value = savedItemID})
                    ' The cascade uses the base price the refresh returns, not the price typed on
                    ' the form.
-                   Dim newBasePrice As Decimal = New FrmItemMasterUiLogic().RefreshSalePrice(liveConnection, transaction, savedItemID)
+                   Dim newBasePrice As Decimal = FrmItemMasterUiLogic.RefreshSalePrice(liveConnection, transaction, savedItemID)
                    If updateExtraUnits Then
-                       Call New FrmItemMasterUiLogic().CascadeBasePriceToUnits(liveConnection, transaction, savedItemID, unitName, newBasePrice)
+                       FrmItemMasterUiLogic.CascadeBasePriceToUnits(liveConnection, transaction, savedItemID, unitName, newBasePrice)
                    End If
                End Sub
     End Function

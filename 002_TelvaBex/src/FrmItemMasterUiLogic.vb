@@ -2,7 +2,7 @@
 ''' Stateless helpers for the item screen; the private constructor keeps the class from being
 ''' instantiated.
 ''' </summary>
-Public NotInheritable Class FrmItemMasterUiLogic
+Partial Public NotInheritable Class FrmItemMasterUiLogic
     Public Const PrinterInheritLabel As String = "حسب الفئة"
 
     Private Sub New()
