@@ -1,3 +1,5 @@
+Imports DevExpress.XtraEditors
+
 Partial Public Class FrmQaidHaraka
 
     ' A workspace that opens this report may limit it to the sheets in WorkspaceSheetIDs.
@@ -38,6 +40,61 @@ Partial Public Class FrmQaidHaraka
             FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر تحديث رصيد الحسابات.", ex, "FrmQaidHaraka.BtnRefreshTreeMelsavel_Click", Me, ex.Message, MessageBoxIcon.Hand, "")
             Exit Sub
         End Try
+        BtnSearch.PerformClick()
+    End Sub
+
+    ''' <summary>
+    ''' Locks (reviews) or, with BtnSetAsNotDon as sender, unlocks the journal entries of the selected
+    ''' rows (the focused row when none is selected). The journal lock/unlock permission is checked
+    ''' first and any doubt refuses; each entry goes through the guarded toggle and is only flipped
+    ''' when its stored state differs from the one asked for.
+    ''' </summary>
+    Private Sub BtnSetAsDon_Click(sender As Object, e As EventArgs) Handles BtnSetAsDon.Click, BtnSetAsNotDon.Click
+        Dim unlocking As Boolean = sender Is BtnSetAsNotDon
+        Dim wanted As Integer = If(unlocking, 0, 1)
+        Dim allowed As Boolean = False
+        Try
+            allowed = SilaPermissionEvaluator.CanLockDocument(If(unlocking, "accounting.journal.unlock", "accounting.journal.lock"))
+        Catch
+            allowed = False
+        End Try
+        If Not allowed Then
+            XtraMessageBox.Show("عذرًا... لا تملك صلاحية «" & If(unlocking, "فتح القفل", "قفل وفتح") & "» القيود.", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Exit Sub
+        End If
+
+        Dim rowHandles As New List(Of Integer)(GridView1.GetSelectedRows())
+        If rowHandles.Count = 0 AndAlso GridView1.FocusedRowHandle >= 0 Then rowHandles.Add(GridView1.FocusedRowHandle)
+        Dim qaidIDs As List(Of Long) = rowHandles.Select(Function(h) CLng(OBJ.ToDec(GridView1.GetRowCellValue(h, colQaidID), Nothing))).Where(Function(id) id > 0).Distinct().ToList()
+        If qaidIDs.Count = 0 Then Exit Sub
+
+        Dim Txt As String = If(unlocking, "إلغـاء مـراجـعـة الحركة", "مـراجـعـة وقفل الحركة")
+        If XtraMessageBox.Show("هـل تريد تأكيد " & Txt & " لعدد " & qaidIDs.Count & " قيد ؟", "رسـالة", MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then Exit Sub
+
+        Dim changed As Integer = 0
+        Dim failures As New List(Of String)()
+        For Each qaidID As Long In qaidIDs
+            Dim stored As DataTable = VelratoReadOnlyDataLoader.ExecuteDataTable("SELECT ISNULL(QaidDon,0) AS QaidDon FROM dbo.TblQaidNo WHERE QaidID=@q",
+                New List(Of SqlClient.SqlParameter) From {New SqlClient.SqlParameter("@q", SqlDbType.BigInt) With {.Value = qaidID}}, 30)
+            If stored.Rows.Count = 0 Then Continue For
+            If CInt(OBJ.ToDec(stored.Rows(0)("QaidDon"), Nothing)) = wanted Then Continue For
+            Dim reason As String = ""
+            Dim result As Integer = VelratoHospitalFinancialScope.TryToggleJournalReviewed(OBJ.SQLconn, qaidID, 5000, reason)
+            ' A state changed by someone else between the read and the toggle is flipped back.
+            If result >= 0 AndAlso result <> wanted Then result = VelratoHospitalFinancialScope.TryToggleJournalReviewed(OBJ.SQLconn, qaidID, 5000, reason)
+            If result = wanted Then
+                changed += 1
+            Else
+                failures.Add(qaidID.ToString() & ": " & If(reason.Trim = "", "تعذر تبديل مراجعة القيد", reason))
+            End If
+        Next
+
+        SetUserHistory(0, 0, Txt, Txt & " لعدد " & changed & " قيد عند الساعة: " & Now() & " ")
+        If failures.Count > 0 Then
+            XtraMessageBox.Show("تم " & Txt & " لعدد " & changed & " قيد، وتعذر:" & vbCrLf & String.Join(vbCrLf, failures.Take(20)), "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        Else
+            XtraMessageBox.Show("تم " & Txt & " لعدد " & changed & " قيد", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        End If
         BtnSearch.PerformClick()
     End Sub
 End Class
