@@ -166,14 +166,19 @@ Partial Public Class FrmScanner
     End Sub
 
     Private Function ReadEntries() As List(Of SilaArchiveEntry)
-        If Not serviceArchiveEnabled Then Return FilterCenterFiles(archiveStore.List())
+        ' Each entry carries the folder rights this form holds, so its note rights follow them.
+        If Not serviceArchiveEnabled Then Return WithRights(FilterCenterFiles(archiveStore.List()))
         Dim rows = MedicalServiceExecutionService.ReadAttachments(scopedService, MedicalClinicalSql.UserNo())
         Dim values As New List(Of SilaArchiveEntry)
         For Each row As DataRow In rows.Rows
             ' A null SaveDate becomes Date.MinValue.
             values.Add(New SilaArchiveEntry With {.IDNumber = CLng(row("IDNumber")), .FileName = Convert.ToString(row("FileName")), .FileType = Convert.ToString(row("FileType")), .FileGroup = Convert.ToString(row("FileGroup")), .SavedAt = If(IsDBNull(row("SaveDate")), Date.MinValue, CDate(row("SaveDate"))), .MedicalServiceID = scopedService.MedicalServiceID})
         Next
-        Return FilterCenterFiles(values)
+        Return WithRights(FilterCenterFiles(values))
+    End Function
+    Private Function WithRights(entries As List(Of SilaArchiveEntry)) As List(Of SilaArchiveEntry)
+        For Each entry In entries : entry.Rights = centerRights : Next
+        Return entries
     End Function
     Private ReadOnly typeIcons As New Dictionary(Of String, Image)(StringComparer.OrdinalIgnoreCase)
     Private Function TypeIcon(extension As String) As Image

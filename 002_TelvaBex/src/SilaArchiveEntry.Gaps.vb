@@ -8,4 +8,24 @@ Partial Public NotInheritable Class SilaArchiveEntry
             Return Me.IDNumber > 0
         End Get
     End Property
+
+    ''' <summary>
+    ''' The folder rights the archive granted when the entry was read; None (the default) until
+    ''' the reader sets them, so an entry of unknown rights can do nothing.
+    ''' </summary>
+    Public Property Rights As SilaArchiveFolderRights = SilaArchiveFolderRights.None
+
+    ''' <summary>A saved entry whose folder grants Edit may have its notes corrected.</summary>
+    Public ReadOnly Property CanCorrect As Boolean
+        Get
+            Return IsArchiveEntry AndAlso (Rights And SilaArchiveFolderRights.Edit) <> 0
+        End Get
+    End Property
+
+    ''' <summary>A saved entry whose folder grants Add may have replies added to its notes.</summary>
+    Public ReadOnly Property CanReply As Boolean
+        Get
+            Return IsArchiveEntry AndAlso (Rights And SilaArchiveFolderRights.Add) <> 0
+        End Get
+    End Property
 End Class
