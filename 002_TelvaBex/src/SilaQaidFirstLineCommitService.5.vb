@@ -26,7 +26,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
                 Dim allocatorError = EnsureNumberAllocator(connection)
                 If allocatorError <> "" Then Return SilaQaidBatchCommitResult.Failure(-1, "NUMBER_ALLOCATOR_UNAVAILABLE", allocatorError, "")
                 Using transaction = connection.BeginTransaction(IsolationLevel.Serializable)
-                    Dim result = ExecuteCurrencySettlementWithin(frozen, firstDraft, offsetDraft, expectedForeign, expectedBase, targetBase, baseCurrency, connection, transaction, AddressOf authority.AllowsNewManual, AddressOf authority.AllowsNewStoredManual, AddressOf firstDraft.IsAllowed, Function(table, exclude) firstDraft.IsAuthorized(table, exclude))
+                    Dim result = ExecuteCurrencySettlementWithin(frozen, firstDraft, offsetDraft, expectedForeign, expectedBase, targetBase, baseCurrency, connection, transaction, AddressOf authority.AllowsNewManual, AddressOf authority.AllowsNewStoredManual, Function(line) authority.AllowsCopyLine(connection, transaction, frozen.DocumentType, frozen.SaveUser, line), Function(table, exclude) RevaluationRecordAllowed(table, exclude, branch, baseCurrency, frozen.SaveUser))
                     If Not result.Succeeded Then Return result
                     ' This must stay before Commit. An exception thrown inside Commit then falls
                     ' into the unknown-outcome branch below.
@@ -152,10 +152,10 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
                 If allocatorError <> "" Then Return SilaQaidBatchCommitResult.Failure(-1, "NUMBER_ALLOCATOR_UNAVAILABLE", allocatorError, "")
                 Using transaction = connection.BeginTransaction(IsolationLevel.Serializable)
                     Dim result = ExecuteRevaluationWithin(frozen, frozenBalances, frozenRates, baseCurrency, lossAccount, profitAccount, costCurrency, connection, transaction, AddressOf authority.AllowsNewManual, AddressOf authority.AllowsNewStoredManual,
-                                                          Function(item) item.IsRevaluationAllowed(),
+                                                          Function(item) authority.AllowsCopyLine(connection, transaction, frozen.DocumentType, frozen.SaveUser, item),
                                                           Function(table, exclude) RevaluationRecordAllowed(table, exclude, branchID, baseCurrency, frozen.SaveUser),
-                                                          Function(commandResult) PostRevaluationDocument(commandResult),
-                                                          Function(record) authority.AllowsKnown(record))
+                                                          Function(commandResult) PostRevaluationDocument(connection, transaction, commandResult, frozen.DocumentType, frozen.SaveUser),
+                                                          Function(record) authority.AllowsNewStoredManual(connection, transaction, record, "Create"))
                     If Not result.Succeeded Then Return result
                     durable = True
                     transaction.Commit()

@@ -202,7 +202,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         End If
         ' Posting runs through the desktop lane guard, so a refusal leaves the invoice saved but
         ' held.
-        If post Then PostOrHoldDesktop(c, tx, result, Sub() PostWebInvoiceOnDesktopLane(c, tx, result, actor, If(treeOverride, cashBoxId, 0)))
+        If post Then PostOrHoldDesktop(c, tx, result, Sub() PostWebInvoice(c, tx, result, actor, If(treeOverride, cashBoxId, 0)))
         Return result
     End Function
 

@@ -230,7 +230,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
         invoice As Long, sheet As Long, outputLineID As Long, rawLineID As Long,
         actualBaseQuantity As Decimal, expectedSnapshot As String) As VelratoManufacturingBatchDocument
         Return RunDraft(connectionString, invoice, sheet, expectedSnapshot,
-            Sub(connection, transaction) AddManual(connection, transaction, invoice, sheet,
+            Sub(connection, transaction) AddRawContribution(connection, transaction, invoice, sheet,
                 outputLineID, rawLineID, actualBaseQuantity))
     End Function
 
@@ -238,7 +238,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
         invoice As Long, sheet As Long, assignedOutputLineID As Long,
         expectedSnapshot As String) As VelratoManufacturingBatchDocument
         Return RunDraft(connectionString, invoice, sheet, expectedSnapshot,
-            Sub(connection, transaction) ReconcileRawRows(connection, transaction, invoice, sheet))
+            Sub(connection, transaction) ResyncRawContributions(connection, transaction, invoice, sheet, assignedOutputLineID))
     End Function
 
     Public Shared Function ExecuteRawMutationDraft(connectionString As String,
