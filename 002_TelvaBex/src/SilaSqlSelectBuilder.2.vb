@@ -95,7 +95,7 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
         End If
 
         Dim userText = VelratoCanonicalTerms.NormalizeArabic(If(plan.UserText, "")).ToLowerInvariant()
-        Return VelratoCanonicalTerms.ContainsAny(userText, New String() {U2(&H62D, &H635, &H629), U2(&H635, &H644, &H627, &H62D, &H64A, &H629), U2(&H627, &H644, &H635, &H644, &H627, &H62D, &H64A, &H629), U2(&H62A, &H627, &H631, &H64A, &H62E, &H20, &H627, &H644, &H635, &H644, &H627, &H62D, &H64A, &H629), U2(&H62A, &H627, &H631, &H64A, &H62E, &H20, &H627, &H646, &H62A, &H647, &H627, &H621, &H20, &H627, &H644, &H635, &H644, &H627, &H62D, &H64A, &H629), "expiry", "expiration"})
+        Return VelratoCanonicalTerms.ContainsAny(userText, New String() {VelratoInvoiceItemInputExtractor.ArabicWord(&H62D, &H635, &H629), VelratoInvoiceItemInputExtractor.ArabicWord(&H635, &H644, &H627, &H62D, &H64A, &H629), VelratoInvoiceItemInputExtractor.ArabicWord(&H627, &H644, &H635, &H644, &H627, &H62D, &H64A, &H629), VelratoInvoiceItemInputExtractor.ArabicWord(&H62A, &H627, &H631, &H64A, &H62E, &H20, &H627, &H644, &H635, &H644, &H627, &H62D, &H64A, &H629), VelratoInvoiceItemInputExtractor.ArabicWord(&H62A, &H627, &H631, &H64A, &H62E, &H20, &H627, &H646, &H62A, &H647, &H627, &H621, &H20, &H627, &H644, &H635, &H644, &H627, &H62D, &H64A, &H629), "expiry", "expiration"})
     End Function
 
     Private Shared Function BuildInventoryValueSourceConditions(plan As SilaQueryPlan, useSlahiaSource As Boolean) As List(Of String)

@@ -1629,7 +1629,7 @@ Public NotInheritable Class VelratoInvoiceItemInputExtractor
     ''' <summary>
     ''' Each argument is appended as one UTF-16 code unit.
     ''' </summary>
-    Private Shared Function ArabicWord(ParamArray codes As Integer()) As String
+    Friend Shared Function ArabicWord(ParamArray codes As Integer()) As String
         Dim builder As New StringBuilder()
         If codes IsNot Nothing Then
             For Each code As Integer In codes
