@@ -28,6 +28,16 @@ Friend NotInheritable Class SilaDocumentReaderClearance
         Return CInt(SilaDocumentClassification.Clearance(Function(key) SilaPermissionEvaluator.EvaluateFor(subject, key, False).ExecuteAllowed))
     End Function
 
+    ''' <summary>
+    ''' The level of the reader behind the current chat (see RestrictedLevel); with no chat in this
+    ''' flow, the level of the user signed in to the program.
+    ''' </summary>
+    Friend Shared Function CurrentTelegramLevel(connectionString As String) As Integer
+        Dim session As SilaTelegramAuthSession = Nothing
+        If SilaPermissionService.TryGetCurrentSession(session) Then Return RestrictedLevel(connectionString, session.UserNo)
+        Return RestrictedLevel(connectionString, CLng(TelvaBexModule.OBJ.ToDec(TelvaBexModule.User)))
+    End Function
+
     ''' <summary>" AND alias.DocumentClassification&lt;=level", or "" when there is no limit.</summary>
     Friend Shared Function ListCondition(connectionString As String, userNo As Long, headerAlias As String) As String
         Dim level = RestrictedLevel(connectionString, userNo)
