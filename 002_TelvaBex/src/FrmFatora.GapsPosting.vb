@@ -1,0 +1,105 @@
+Imports System.Data.SqlClient
+Imports System.Globalization
+
+Partial Public Class FrmFatora
+
+    ''' <summary>
+    ''' Builds the journal posting run (azy) from the values SaveTblQaid_FireAndForget took on the UI
+    ''' thread. Each field gets the value its use in azy.vnw names: vlh/vli/vlp the document and its
+    ''' QaidID, vlu/vly and vls/vlt the cash and card debits, vmf the net, vmk/vml the total and
+    ''' discount, vmi/vmm the sheet's sales and allowed-discount accounts, vmo/vms/vmq/vmr the cost,
+    ''' its account, the stop-cost flag and the store, vmt/vmu/vmv/vmw the commission account, its
+    ''' pay rule, the invoice kind and the percent base, vnf/vng/vnh/vni the store moves. The
+    ''' arguments that repeat a value already mapped (repeatedTotal1, repeatedTotal2 and invoiceTotal
+    ''' repeat invoiceTotalPay, invoiceDiscount repeats invoiceAlkhasm) and baseNet (already in base
+    ''' currency, while vni is multiplied by the rate) have no field of their own.
+    ''' Returns Nothing when there is no document or no journal header to post to, the same values
+    ''' CommitInvoiceJournalBatch refuses.
+    ''' </summary>
+    Private Function CaptureFatoraQaidPostingJob(repeatedTotal1 As Decimal, repeatedTotal2 As Decimal, cardTree As String,
+                                                 qaidId As String, fatoraId As Object, documentType As Object,
+                                                 cashAmount As Decimal, cardAmount As Decimal, netAmount As Decimal, invoiceTotal As Decimal, invoiceDiscount As Decimal,
+                                                 cashTree As String, secondTree As Object, treeCostId As Object, projectId As Object, branchId As Object, projectItemId As Object,
+                                                 entajStoreId As Object, fromStoreId As Object, toStoreId As Object,
+                                                 workOrderId As Object, workOrderMoveType As Object, currSarf As Object, currId As Object, del As Object, fatoraNote As String, documentWait As Object,
+                                                 invoiceTotalPay As Decimal, invoiceAlkhasm As Decimal, invoiceAlsafy As Decimal,
+                                                 salesTree As String, allowedDiscountTree As String, costSaleTree As String, stopCostSale As Integer,
+                                                 storeId As Object, mandobExpenseTree As String, currNet As Object, title As String, fatoraType As Integer,
+                                                 treeJardType As Object, mandobPayRule As Object, totalCost As Object, baseNet As Object,
+                                                 oldTrees As DataTable) As azy
+        Dim invoice = CLng(OBJ.ToDec(fatoraId, Nothing))
+        Dim sheet = CLng(OBJ.ToDec(documentType, Nothing))
+        Dim qaid = CLng(OBJ.ToDec(qaidId, Nothing))
+        ' A staged sales posting allocates its own QaidID inside the commit.
+        If invoice <= 0 OrElse sheet <= 0 OrElse (qaid <= 0 AndAlso _stagedSalesPosting Is Nothing) Then Return Nothing
+
+        ' Each request gets its own version, so a failed run does not suspend a document that a
+        ' newer request has since taken over.
+        JournalSaveRequestVersion += 1
+        Dim connection = OBJ.SQLconn.ConnectionString
+        Dim writer As New SilaDataAccess
+        writer.SQLconn.ConnectionString = connection
+        Dim job As New azy With {
+            .vlg = CaptureFatoraJournalContext(), .vlh = invoice, .vli = sheet, .vlj = FormType_Number, .vlp = qaid,
+            .vlk = Threading.Thread.CurrentThread.CurrentCulture, .vll = Threading.Thread.CurrentThread.CurrentUICulture,
+            .vlo = _stagedSalesPosting, .vlq = UsesAtomicSalesPosting, .vlr = writer,
+            .vls = OBJ.ToDec(cardTree, Nothing), .vlt = cardAmount, .vlu = OBJ.ToDec(cashTree, Nothing), .vly = cashAmount, .vmf = netAmount,
+            .vlv = treeCostId, .vlw = workOrderId, .vlx = workOrderMoveType, .vlz = currSarf, .vma = documentWait,
+            .vmb = fatoraNote, .vmc = currId, .vmd = del, .vme = SilaDimensionTags.QaidFragment(projectId, branchId, projectItemId),
+            .vmg = Sheet_Fatora_Masrof, .vmh = secondTree,
+            .vmi = salesTree, .vmx = Sheet_TreeID_MardodPay, .vmz = Sheet_TreeID_TotalShra, .vnd = Sheet_TreeID_MardodShra,
+            .vmk = invoiceTotalPay, .vml = invoiceAlkhasm, .vmm = allowedDiscountTree, .vnb = Sheet_TreeID_AlKhasmAlMoktasab, .vnc = Sheet_TreeID_AlKhasmAlMoktasab1,
+            .vmn = title, .vmo = totalCost, .vmp = treeJardType, .vmq = stopCostSale, .vmr = storeId, .vms = costSaleTree,
+            .vmt = mandobExpenseTree, .vmu = mandobPayRule, .vmv = fatoraType, .vmw = currNet,
+            .vnf = fromStoreId, .vng = toStoreId, .vnh = entajStoreId, .vni = invoiceAlsafy,
+            .vnj = Sheet_SkipSetItemOrHesabMelsavel, .vnk = OBJ.ToDec(ProgDr("CostAsSarShra")) <> 0, .vnn = oldTrees,
+            .vnp = OBJ.ToDec(User, Nothing), .vnq = SysCurrID, .vnr = _legacyPreviousApprovedSnapshot, .vns = Me}
+        ' The staged sales posting is consumed by this run.
+        _stagedSalesPosting = Nothing
+        If job.vlq Then
+            ' The legs are staged and committed in one transaction, checked against the invoice as
+            ' it stands now, with the marble postings run inside that transaction.
+            writer.BeginInvoiceJournalBatch()
+            Dim snapshot As New axl With {.uxx = connection, .uxy = invoice, .uxz = sheet, .uya = FormType_Number}
+            job.vln = Task.Run(New Func(Of String)(AddressOf snapshot.uyb))
+            job.vnl = CaptureMarblePostingAction(invoice, sheet, CDec(OBJ.ToDec(documentWait, Nothing)), CLng(OBJ.ToDec(SysCurrID, Nothing)), CLng(OBJ.ToDec(User, Nothing)), connection)
+        Else
+            job.vln = Task.FromResult(Of String)(Nothing)
+        End If
+        Return job
+    End Function
+
+    ''' <summary>
+    ''' Queues the run behind the form's earlier journal writes; with nothing queued yet it starts at
+    ''' once. The task's message is the run's refusal text, or the saved entry's check.
+    ''' </summary>
+    Private Sub RunQaidPostingJobNowOrQueue(job As azy)
+        SyncLock PendingSaveQaidLock
+            If JournalSaveTail Is Nothing Then JournalSaveTail = Task.CompletedTask
+        End SyncLock
+        Dim context = job.vlg
+        Dim waitState = CDec(OBJ.ToDec(job.vma, Nothing))
+        QueueInvoiceJournalWrite(
+            AddressOf job.vnw,
+            Function()
+                If Not String.IsNullOrWhiteSpace(job.vno) Then Return job.vno
+                If job.vlo IsNot Nothing AndAlso job.vlo.SuppressJournal Then Return ""
+                Return ValidateSavedQaidForPrint(CLng(OBJ.ToDec(job.vlp, Nothing)), context.FatoraID, context.DocumentType, waitState, context.ConnectionString)
+            End Function,
+            Sub()
+                If job.vnn IsNot Nothing Then job.vnn.Dispose()
+            End Sub,
+            context.FatoraID, context.DocumentType, context.ConnectionString, context.RequestVersion)
+    End Sub
+
+    ' The inventory screens are told about a balance in the company and data scope the invoice was
+    ' posted under.
+    Partial Friend Class FatoraJournalContext
+        Friend Function ToScopedInventoryContext() As VelratoInventoryScreenInvalidation.ScopedContext
+            Return New VelratoInventoryScreenInvalidation.ScopedContext With {
+                .ConnectionString = ConnectionString, .ScopeIdentity = VelratoWorkspaceAuthorizationService.CurrentScopeIdentity(),
+                .FatoraID = FatoraID, .DocumentType = DocumentType}
+        End Function
+    End Class
+
+End Class
