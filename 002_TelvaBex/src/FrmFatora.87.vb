@@ -77,12 +77,13 @@ Partial Public Class FrmFatora
                     If directResult Is Nothing Then Return
                 End If
             End If
-            ' Services are decorated into a new list, so the cached catalog's own Services list is
-            ' not replaced.
+            ' Services are copied into a new list with their prices in the document's currency, so
+            ' the cached catalog's own Services list is not replaced.
+            Dim documentPrice As New axf(Nothing) With {.uwz = companyExchangeRate}
             Dim editorCatalog As New VelratoMarbleCatalog With {
                 .Version = invoiceCatalog.Version,
                 .TechnicianRates = invoiceCatalog.TechnicianRates,
-                .Services = invoiceCatalog.Services.Select(Function(item) invoiceFactoryService.AttachSketch(invoiceFactoryService.AttachWorkoutClosure(item))).ToList()
+                .Services = invoiceCatalog.Services.Select(Function(item) documentPrice.uxe(item)).ToList()
             }
             Using editor As New FrmMarbleEditor() With {
                 .DocumentTypeSheet = documentTypeSheet,

@@ -1,6 +1,3 @@
-Imports System.Data.SqlClient
-Imports System.Globalization
-
 Partial Public Class FrmFatora
 
     ''' <summary>
@@ -42,7 +39,7 @@ Partial Public Class FrmFatora
         Dim job As New azy With {
             .vlg = CaptureFatoraJournalContext(), .vlh = invoice, .vli = sheet, .vlj = FormType_Number, .vlp = qaid,
             .vlk = Threading.Thread.CurrentThread.CurrentCulture, .vll = Threading.Thread.CurrentThread.CurrentUICulture,
-            .vlo = _stagedSalesPosting, .vlq = UsesAtomicSalesPosting, .vlr = writer,
+            .vlo = _stagedSalesPosting, .vlq = (FormType_Number = 1 OrElse FormType_Number = 3 OrElse _stagedSalesPosting IsNot Nothing), .vlr = writer,
             .vls = OBJ.ToDec(cardTree, Nothing), .vlt = cardAmount, .vlu = OBJ.ToDec(cashTree, Nothing), .vly = cashAmount, .vmf = netAmount,
             .vlv = treeCostId, .vlw = workOrderId, .vlx = workOrderMoveType, .vlz = currSarf, .vma = documentWait,
             .vmb = fatoraNote, .vmc = currId, .vmd = del, .vme = SilaDimensionTags.QaidFragment(projectId, branchId, projectItemId),
@@ -57,8 +54,10 @@ Partial Public Class FrmFatora
         ' The staged sales posting is consumed by this run.
         _stagedSalesPosting = Nothing
         If job.vlq Then
-            ' The legs are staged and committed in one transaction, checked against the invoice as
-            ' it stands now, with the marble postings run inside that transaction.
+            ' Sales and sales returns, and any staged posting, stage their legs and commit them in
+            ' one transaction (which also refreshes the balances and stock), checked against the
+            ' invoice as it stands now and with the marble postings run inside it. Other forms
+            ' write their legs directly and their callers refresh the stock.
             writer.BeginInvoiceJournalBatch()
             Dim snapshot As New axl With {.uxx = connection, .uxy = invoice, .uxz = sheet, .uya = FormType_Number}
             job.vln = Task.Run(New Func(Of String)(AddressOf snapshot.uyb))
