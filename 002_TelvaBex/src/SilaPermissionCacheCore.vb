@@ -13,7 +13,7 @@ Public NotInheritable Class SilaAuthorizationMessages
     End Sub
 End Class
 
-Public NotInheritable Class SilaPermissionPriorMetadata
+Partial Public NotInheritable Class SilaPermissionPriorMetadata
     Private ReadOnly fieldsValue As ReadOnlyDictionary(Of String, String)
 
     ''' <summary>

@@ -1,4 +1,4 @@
-Public NotInheritable Class SilaPermissionCatalog
+Partial Public NotInheritable Class SilaPermissionCatalog
     ''' <summary>
     ''' A bridge counts as a late column in IsLateColumnDefinition and LateBridgeKeys when it meets
     ''' three conditions: BackfillVersion at or above this value, no SeedFromKey, and exactly one

@@ -9,7 +9,7 @@ Imports System.Linq
 ''' transaction, and one-time data migrations are each recorded as a row in
 ''' TblSecurityMigrationState, keyed by version number.
 ''' </summary>
-Public NotInheritable Class SilaPermissionV2SchemaService
+Partial Public NotInheritable Class SilaPermissionV2SchemaService
     ''' <summary>
     ''' Stored as MigrationVersion rows, as is PriorSchemaVersion; catalog backfills use 1001 and
     ''' above, so the two ranges never share a key. This value is also part of the session cache

@@ -1,6 +1,6 @@
 Imports System.Globalization
 
-Public NotInheritable Class VelratoPermissionDefinition
+Partial Public NotInheritable Class VelratoPermissionDefinition
     Public Property PermissionKey As String = String.Empty
     Public Property ParentKey As String = String.Empty
     Public Property DomainKey As String = String.Empty
@@ -210,7 +210,7 @@ End Class
 ''' Immutable action-contract review intent for one canonical resource,
 ''' semantic version, expected profile version and expected contract revision.
 ''' </summary>
-Public NotInheritable Class VelratoActionContractReviewIntent
+Partial Public NotInheritable Class VelratoActionContractReviewIntent
     Public ReadOnly Property ResourceKey As String
     Public ReadOnly Property SemanticVersion As Integer
     Public ReadOnly Property ExpectedProfileVersion As Integer
