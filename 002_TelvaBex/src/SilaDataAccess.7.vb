@@ -42,7 +42,7 @@ Partial Public Class SilaDataAccess
     End Function
 
     Public Function InsertIT(sql As String, TableName As String) As String
-        Return MyBase.CaptureCurrentCultureOperation(Function() ExecuteInsertIT(sql, TableName))
+        Return Me.CaptureCurrentCultureOperation(Function() ExecuteInsertIT(sql, TableName))
     End Function
 
     Private Function ExecuteInsertIT(sql As String, TableName As String) As String

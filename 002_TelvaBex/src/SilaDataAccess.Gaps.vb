@@ -212,4 +212,33 @@ Partial Public Class SilaDataAccess
         Return schema
     End Function
 
+    ' Runs one operation and puts the calling thread's culture and UI culture back afterwards,
+    ' whatever the operation set them to or however it ended.
+    Protected Function CaptureCurrentCultureOperation(Of T)(operation As Func(Of T)) As T
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Dim uiCulture = Threading.Thread.CurrentThread.CurrentUICulture
+        Try
+            Return operation()
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+            Threading.Thread.CurrentThread.CurrentUICulture = uiCulture
+        End Try
+    End Function
+
+    ' Gives every still-empty column of a new insert row the empty value of its type (0, False, an
+    ' empty text, the current time for dates), so the insert that lists every column sends no
+    ' NULL where the table has none. Other types (bytes, ids) stay DBNull.
+    Private Shared Sub InsertNewDefaultValue(row As DataRow)
+        For Each column As DataColumn In row.Table.Columns
+            If Not row.IsNull(column) Then Continue For
+            Select Case Type.GetTypeCode(column.DataType)
+                Case TypeCode.Boolean : row(column) = False
+                Case TypeCode.String : row(column) = String.Empty
+                Case TypeCode.DateTime : row(column) = DateTime.Now
+                Case TypeCode.Byte, TypeCode.SByte, TypeCode.Int16, TypeCode.UInt16, TypeCode.Int32, TypeCode.UInt32,
+                     TypeCode.Int64, TypeCode.UInt64, TypeCode.Single, TypeCode.Double, TypeCode.Decimal
+                    row(column) = Convert.ChangeType(0, column.DataType, Globalization.CultureInfo.InvariantCulture)
+            End Select
+        Next
+    End Sub
 End Class

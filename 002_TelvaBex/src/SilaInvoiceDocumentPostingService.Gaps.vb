@@ -39,4 +39,45 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
             If table Is Nothing OrElse Not table.Columns.Contains(name) Then Throw New InvalidOperationException("مقترح التصحيح غير مكتمل.")
         Next
     End Sub
+    ' The inventory account of a manufacturing note's own movement (event kind 1). The note is
+    ' still a draft without a journal, so the account is the one its stock journal would use: the
+    ' movement's store account (StoreAccount), the header store standing in for a line without a
+    ' store. A failure is a binding exception, so a preview files it for review.
+    Friend Shared Function EffectiveSourceInventoryAccount(con As SqlConnection, tx As SqlTransaction, origin As Long, originSheet As Long,
+                                                           movement As DataRow, header As DataRow, lockRows As Boolean) As Long
+        If movement Is Nothing OrElse Number(movement, "FatoraID") <> origin OrElse Number(movement, "DocumentType") <> originSheet Then
+            Throw New VelratoCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "حركة المصدر لا تخص مذكرة التصنيع نفسها.")
+        End If
+        Dim store = CLng(Number(movement, "StoreID"))
+        If store <= 0 Then
+            If header Is Nothing Then
+                Dim headers = Query(con, tx, "SELECT StoreID FROM dbo.TblFatora" & SnapshotLockHint(lockRows) & " WHERE FatoraID=@invoice AND DocumentType=@sheet", "@invoice", origin, "@sheet", originSheet)
+                If headers.Rows.Count = 1 Then header = headers.Rows(0)
+            End If
+            If header IsNot Nothing Then store = CLng(Number(header, "StoreID"))
+        End If
+        Dim value = Scalar(con, tx, "SELECT s.StoreTreeID FROM dbo.TblStore s" & SnapshotLockHint(lockRows) & " JOIN dbo.TblTree t ON t.TreeID=s.StoreTreeID WHERE s.StoreID=@id AND ISNULL(t.Del,0)<>1", "@id", store)
+        If store <= 0 OrElse value Is Nothing OrElse value Is DBNull.Value OrElse Convert.ToInt64(value) <= 0 Then
+            Throw New VelratoCountJournalBindingException(SilaManufacturingReviewReason.AmbiguousCostJournalBinding, "مخزن حركة المصدر غير مرتبط بحساب مالي صالح.")
+        End If
+        Return Convert.ToInt64(value)
+    End Function
+
+    ' A manufacturing revision may be opened (editable False) or created from the source
+    ' (editable True) only when the current user's captured authority allows it for the sheet and
+    ' every store of its lines; anything else refuses.
+    Private Shared Function AuthorizeEditableDocument(con As SqlConnection, tx As SqlTransaction, header As DataRow, rows As DataTable, editable As Boolean) As Boolean
+        Dim authority = SilaQaidDocumentCommandService.CurrentAuthority.TryCapture()
+        If authority Is Nothing OrElse authority.Actor <= 0 Then Return False
+        Return authority.AllowsManufacturingRevision(con, tx, header, rows, editable)
+    End Function
+
+    ' The withdrawal check of a revision: withdrawing the posted effect is a correction that
+    ' cancels (not approves) the source, checked at the stage the lifecycle names.
+    Private Shared Function TryCommitFatoraChanges(con As SqlConnection, tx As SqlTransaction, header As DataRow, book As DataRow,
+                                                   stock As DataTable, journal As DataTable, stage As String) As Boolean
+        Dim authority = SilaQaidDocumentCommandService.CurrentAuthority.TryCapture()
+        If authority Is Nothing OrElse authority.Actor <= 0 Then Return False
+        Return authority.AllowsManufacturingCorrection(con, tx, header, book, stock, journal, stage, False)
+    End Function
 End Class
