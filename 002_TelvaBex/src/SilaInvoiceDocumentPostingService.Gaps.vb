@@ -80,4 +80,50 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         If authority Is Nothing OrElse authority.Actor <= 0 Then Return False
         Return authority.AllowsManufacturingCorrection(con, tx, header, book, stock, journal, stage, False)
     End Function
+    ' The legacy save of edited header fields: sql selects the rows to change, data holds their
+    ' "Field=Value," pairs, converted to the columns' types under the given cultures. An invoice
+    ' header (TableName TblFatora) changes only while its document may be edited, checked under
+    ' the same locks as every other invoice mutation. With an audit key each changed row leaves a
+    ' user-history entry naming auditTableName. Returns "" when saved, else the failure text.
+    Friend Shared Function RouteHeaderChangeToStoredProcedure(sql As String, data As String, tableName As String, culture As CultureInfo, uiCulture As CultureInfo,
+                                                              auditSqlKey As String, auditTableName As String) As String
+        Dim callerCulture = Threading.Thread.CurrentThread.CurrentCulture, callerUiCulture = Threading.Thread.CurrentThread.CurrentUICulture
+        Try
+            If culture IsNot Nothing Then Threading.Thread.CurrentThread.CurrentCulture = culture
+            If uiCulture IsNot Nothing Then Threading.Thread.CurrentThread.CurrentUICulture = uiCulture
+            Dim values = PrivaFen.MainLibalary.EvnolorLibalary.ParseLegacyFieldValues(data)
+            Dim invoiceHeader = String.Equals(If(tableName, "").Replace("[", "").Replace("]", "").Split("."c).Last(), "TblFatora", StringComparison.OrdinalIgnoreCase)
+            Using con As New SqlConnection(OBJ.SQLconn.ConnectionString)
+                con.Open()
+                Using tx = con.BeginTransaction(IsolationLevel.Serializable)
+                    Using cmd As New SqlCommand(sql, con, tx), adapter As New SqlDataAdapter(cmd), rows As New DataTable()
+                        adapter.Fill(rows)
+                        If rows.Rows.Count = 0 Then Return "عذراً... هذا السجل غير موجود"
+                        For Each row As DataRow In rows.Rows
+                            If invoiceHeader Then AssertInvoiceMutationAllowed(con, tx, CLng(Number(row, "FatoraID")), CLng(Number(row, "DocumentType")), True)
+                            PrivaFen.MainLibalary.EvnolorLibalary.ApplyFieldValues(row, values)
+                        Next
+                        Using builder As New SqlCommandBuilder(adapter)
+                            adapter.Update(rows)
+                        End Using
+                        If Not String.IsNullOrEmpty(auditSqlKey) Then
+                            For Each row As DataRow In rows.Rows
+                                Execute(con, tx, "INSERT INTO dbo.TblUserHitory(DocumentType,DocumentID,HarakaType,EventDate,EventTime,DayName,HarakaWasf,UserNo,ComputerName) VALUES(@sheet,@id,@kind,@date,@time,@day,@text,@user,@computer)",
+                                        "@sheet", CLng(Number(row, "DocumentType")), "@id", CLng(Number(row, "FatoraID")), "@kind", "تعديل", "@date", DateTime.Today,
+                                        "@time", DateTime.Now.TimeOfDay, "@day", DateTime.Today.ToString("dddd", CultureInfo.CurrentCulture), "@text", If(auditTableName, ""),
+                                        "@user", VelratoWorkspaceAuthorizationService.CurrentUserNumber(), "@computer", Environment.MachineName)
+                            Next
+                        End If
+                    End Using
+                    tx.Commit()
+                End Using
+            End Using
+            Return ""
+        Catch ex As Exception
+            Return ex.Message
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = callerCulture
+            Threading.Thread.CurrentThread.CurrentUICulture = callerUiCulture
+        End Try
+    End Function
 End Class
