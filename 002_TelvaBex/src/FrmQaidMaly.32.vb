@@ -264,7 +264,7 @@ Partial Public Class FrmQaidMaly
     End Sub
 
     Private Function PrepareDocumentExcelImport(dialog As FrmSmartImport) As Boolean
-        Dim state = New QaidXlsxImportState()
+        Dim state = New QaidXlsxImportState(Me)
         If Not _qaidQuickGridEnabled OrElse BarQaidTaswya OrElse MardodPayShra OrElse Not ( _
             GlobalVariables.FormAccess("ملفات الإكسيل", False)) Then Return False
         If OBJ.ToDec(User, Nothing) <> 0 AndAlso Not _

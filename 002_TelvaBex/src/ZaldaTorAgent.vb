@@ -35,4 +35,29 @@ Public NotInheritable Class ZaldaTorAgent
         End If
         Process.Start(New ProcessStartInfo(ZaldaTorCommandLog.LogPath) With {.UseShellExecute = True})
     End Sub
+
+    ''' <summary>
+    ''' Publishes the headless service's device identity (no Windows or program user) into the
+    ''' machine-wide support folder keyed like the ticket screen's, so support can tell which
+    ''' device and version serve the company. Codes and the connection stay out of the file: only
+    ''' the key derived from them names the folder.
+    ''' </summary>
+    Public Shared Sub PublishServiceIdentityOnly(activationConnection As String, appCode As String, activationCode As String,
+                                                 fingerprint As String, clientVersion As String)
+        Dim isUnregistered = String.IsNullOrWhiteSpace(activationCode)
+        Dim key = ZaldaTorStorageScope.ComputeKey(activationConnection, If(isUnregistered, "TelvaBex", appCode),
+                                                  If(isUnregistered, "SUPPORT-UNREGISTERED-V1", activationCode), fingerprint)
+        Dim folder = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData),
+                                     "Velrato Technology", "TelvaBex", "Support", key)
+        IO.Directory.CreateDirectory(folder)
+        Dim identity As New Newtonsoft.Json.Linq.JObject From {
+            {"kind", "service"},
+            {"deviceName", Environment.MachineName},
+            {"appCode", If(isUnregistered, "TelvaBex", If(appCode, ""))},
+            {"isUnregistered", isUnregistered},
+            {"clientVersion", If(clientVersion, "")},
+            {"publishedUtc", DateTime.UtcNow.ToString("o", Globalization.CultureInfo.InvariantCulture)}}
+        IO.File.WriteAllText(IO.Path.Combine(folder, "service-identity.json"), identity.ToString(), New Text.UTF8Encoding(False))
+        Trace.TraceInformation("ZALDATOR_SERVICE_IDENTITY PUBLISHED Machine=" & Environment.MachineName)
+    End Sub
 End Class
