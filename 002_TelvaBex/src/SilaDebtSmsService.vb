@@ -100,8 +100,8 @@ Public NotInheritable Class SilaDebtSmsService
     End Function
 
     Private Shared Function Prepare(chatId As Long, draft As DebtSmsDraft, logContext As SilaAiLogContext) As SilaProcessResult
-        Dim denial = Denial(chatId, logContext)
-        If denial <> "" Then Return SilaProcessResult.CreateFailure(denial, "")
+        Dim refusal = Denial(chatId, logContext)
+        If refusal <> "" Then Return SilaProcessResult.CreateFailure(refusal, "")
         Try
             draft.Rows = ReadDebtors()
         Catch ex As Exception
@@ -218,8 +218,8 @@ Public NotInheritable Class SilaDebtSmsService
     End Function
 
     Private Shared Function Send(chatId As Long, draft As DebtSmsDraft, logContext As SilaAiLogContext) As SilaProcessResult
-        Dim denial = Denial(chatId, logContext)
-        If denial <> "" Then Return SilaProcessResult.CreateFailure(denial, "")
+        Dim refusal = Denial(chatId, logContext)
+        If refusal <> "" Then Return SilaProcessResult.CreateFailure(refusal, "")
         For Each row In draft.Rows
             row.SMS_CustomMessage = SMS_Sender.BuildMelsavelSmsTemplateMessage(row, draft.Template)
         Next
