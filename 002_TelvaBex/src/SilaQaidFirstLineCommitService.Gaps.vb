@@ -23,4 +23,13 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         If SilaQaidDocumentCommandService.TrySetPostingStateWithin(connection, transaction, saved.QaidID, sheet, 0, actor, reason) Then Return ""
         Return If(String.IsNullOrEmpty(reason), "REVALUATION_POST_FAILED", reason)
     End Function
+
+    ''' <summary>
+    ''' The stored record of a new opening entry in the given number table. An entry that is not
+    ''' saved yet has no stored row to build a record from, so there is none (Nothing), and the
+    ''' stored-manual check that receives it refuses.
+    ''' </summary>
+    Private Shared Function CreateStoredCommandRecord(numberTableName As String) As VelratoJournalCommandRecordContext
+        Return Nothing
+    End Function
 End Class
