@@ -219,7 +219,7 @@ Public NotInheritable Class VelratoInventoryValuationPreview
 
 End Class
 
-Friend NotInheritable Class VelratoInventoryValuationChange
+Partial Friend NotInheritable Class VelratoInventoryValuationChange
     Public Property Row As DataRow
 
     Public Property Cost As Decimal

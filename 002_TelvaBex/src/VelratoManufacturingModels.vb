@@ -1,7 +1,7 @@
 Option Strict On
 Option Explicit On
 
-Public NotInheritable Class VelratoManufacturingBatchContribution
+Partial Public NotInheritable Class VelratoManufacturingBatchContribution
     Public Property ContributionID As Long
     Public Property OutputLineID As Long
     Public Property RawLineID As Long
