@@ -13,20 +13,20 @@ Partial Public NotInheritable Class VelratoWorkspaceAuthorizationService
     End Function
 
     ''' <summary>
-    ''' The company now open: the server and database of the open connection (the module's names when
-    ''' the connection string cannot be read), trimmed and upper-cased like the data scope key, so
+    ''' The company now open: the server and database of the open connection (the module's names where
+    ''' the connection string does not name them), trimmed and upper-cased like the data scope key, so
     ''' "SERVER|DATABASE". Empty when no company is open.
     ''' </summary>
     Public Shared Function CurrentCompanyIndex() As String
         Dim server = "", database = ""
+        If OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing Then Return String.Empty
         Try
-            If OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing Then Return String.Empty
             Dim connection As New SqlClient.SqlConnectionStringBuilder(OBJ.SQLconn.ConnectionString)
             server = connection.DataSource : database = connection.InitialCatalog
         Catch
-            server = Convert.ToString(ServerName, Globalization.CultureInfo.InvariantCulture)
-            database = Convert.ToString(DataBaseName, Globalization.CultureInfo.InvariantCulture)
         End Try
+        If String.IsNullOrWhiteSpace(server) Then server = Convert.ToString(ServerName, Globalization.CultureInfo.InvariantCulture)
+        If String.IsNullOrWhiteSpace(database) Then database = Convert.ToString(DataBaseName, Globalization.CultureInfo.InvariantCulture)
         server = If(server, "").Trim() : database = If(database, "").Trim()
         If database.Length = 0 Then Return String.Empty
         Return (server & "|" & database).ToUpperInvariant()
