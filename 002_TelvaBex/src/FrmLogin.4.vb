@@ -338,7 +338,7 @@ Partial Public Class FrmLogin
 
     End Sub
 
-    Private Sub OpenVelratoWhatsApp(sender As Object, e As EventArgs)
+    Friend Shared Sub OpenVelratoWhatsApp(sender As Object, e As EventArgs)
 
         If SystemTypeName = VelratoName Then
             Process.Start(New ProcessStartInfo("https://wa.me/218900000000") With {

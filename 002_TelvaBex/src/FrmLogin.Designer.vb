@@ -466,6 +466,7 @@ Partial Class FrmLogin
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.CancelButton = Me.BtnClose
+        Me.KeyPreview = True
         Me.ClientSize = New System.Drawing.Size(602, 261)
         Me.ControlBox = False
         Me.Controls.Add(Me.GroupControl3)

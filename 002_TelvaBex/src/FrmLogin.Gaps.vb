@@ -147,6 +147,29 @@ Partial Public Class FrmLogin
         ZaldaTorRuntime.Open(Me, ZaldaTorEntryPoint.Login, Convert.ToString(DataBaseName), SysCompanyName)
     End Sub
 
+    ''' <summary>
+    ''' Enter in the user-number box moves on to the password; elsewhere it signs in. Alt+F4 is
+    ''' noted so that the close it starts is refused: the form has no close box, and the close
+    ''' button (Escape) and the startup flow close it.
+    ''' </summary>
+    Private Sub FrmLogin_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+        If e.Alt AndAlso e.KeyCode = Keys.F4 Then ALT_F4 = True
+        If e.KeyCode <> Keys.Enter Then Return
+        e.Handled = True
+        If UserNo.ContainsFocus Then UserPass.Select() Else BtnEnter.PerformClick()
+    End Sub
+
+    Private Sub FrmLogin_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+        If Not ALT_F4 Then Return
+        ALT_F4 = False
+        e.Cancel = True
+    End Sub
+
+    ''' <summary>A login closed without signing in ends the program, unless its caller goes back to company selection.</summary>
+    Private Sub FrmLogin_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        If DialogResult <> DialogResult.OK AndAlso UserDr Is Nothing AndAlso Not ReturnToCompanySelectionOnCancel AndAlso Not AllowResidentSelectionReturn Then Application.Exit()
+    End Sub
+
     ''' <summary>Set by a support sign-in; the TblUser sign-in of this form leaves it False.</summary>
     Private IsSupportLogin As Boolean
 

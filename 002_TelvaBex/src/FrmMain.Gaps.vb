@@ -233,6 +233,32 @@ Partial Public Class FrmMain
     Private Sub BarRoomHaraka_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarRoomHaraka.ItemClick
         ShowWorkspaceAwareForm(New FrmRoomHajeHaraka(), Me)
     End Sub
+
+    Private Sub BarRoom_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarRoom.ItemClick
+        ShowWorkspaceAwareForm(New FrmRoom(), Me)
+    End Sub
+
+    ''' <summary>Attendance: the settings screen opened on its fingerprint (BioTime) page.</summary>
+    Private Sub BarBioTime_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarBioTime.ItemClick
+        Dim settings As New FrmSetting
+        settings.XtraTabControl1.SelectedTabPage = settings.XtraTabPageSystemSetting
+        settings.XtraTabControl2.SelectedTabPage = settings.XtraTabPageBioTime
+        ShowWorkspaceAwareForm(settings, Me)
+    End Sub
+
+    ''' <summary>The WhatsApp code on the side panel opens the same chat as the login screen's contact line.</summary>
+    Private Sub PictureBoxQR_Click(sender As Object, e As EventArgs) Handles PictureBoxQR.Click
+        FrmLogin.OpenVelratoWhatsApp(sender, e)
+    End Sub
+
+    ''' <summary>A home section folded or unfolded is stored for the user's group, as the sidebar applies it at the next start; a failed save is only traced.</summary>
+    Private Async Sub workspaceHome_SectionCollapseChanged(key As String, collapsed As Boolean) Handles workspaceHome.SectionCollapseChanged
+        Try
+            Await SilaWorkspaceGroupHomeSectionService.SaveForSessionAsync(VelratoWorkspaceShortcutSessionKey.CaptureCurrent(Long.MinValue), key, collapsed)
+        Catch ex As Exception
+            Trace.TraceWarning("SILA_HOME_SECTION SAVE_FAILED " & ex.GetType().Name)
+        End Try
+    End Sub
     ''' <summary>Fingerprint of the view modules at the last sidebar residency pass.</summary>
     Private _sidebarLastResidencyFingerprint As String = String.Empty
     ''' <summary>Set when a sidebar residency pass was applied, so later passes can be skipped.</summary>
