@@ -238,12 +238,14 @@ Partial Public Class FrmMain
         ShowWorkspaceAwareForm(New FrmRoom(), Me)
     End Sub
 
-    ''' <summary>Attendance: the settings screen opened on its fingerprint (BioTime) page.</summary>
+    ''' <summary>Attendance: opens the fingerprint system (BioTime) at the address kept in the settings' BioTime page.</summary>
     Private Sub BarBioTime_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarBioTime.ItemClick
-        Dim settings As New FrmSetting
-        settings.XtraTabControl1.SelectedTabPage = settings.XtraTabPageSystemSetting
-        settings.XtraTabControl2.SelectedTabPage = settings.XtraTabPageBioTime
-        ShowWorkspaceAwareForm(settings, Me)
+        Dim url = If(ProgDr IsNot Nothing AndAlso ProgDr.Table.Columns.Contains("BioTimeUrl"), Convert.ToString(ProgDr("BioTimeUrl")).Trim(), "")
+        If url = "" Then
+            XtraMessageBox.Show(Me, "لم يُحدَّد عنوان نظام البصمة BioTime في الإعدادات.", "الحضور والانصراف", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            Return
+        End If
+        Process.Start(New ProcessStartInfo(url) With {.UseShellExecute = True})
     End Sub
 
     ''' <summary>The WhatsApp code on the side panel opens the same chat as the login screen's contact line.</summary>
