@@ -12,7 +12,7 @@ Public Class EventJoinMainTests
 
     <Fact>
     Public Sub LoginRefusesTheCloseThatAltF4Starts()
-        Using login As New FrmLogin()
+        Using login As New FrmLogin() With {.ReturnToCompanySelectionOnCancel = True}
             Dim windowWithoutLoad = login.Handle
             PressKey(login, Keys.Alt Or Keys.F4)
             login.Close()
