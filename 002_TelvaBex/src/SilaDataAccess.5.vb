@@ -398,7 +398,7 @@ Partial Public Class SilaDataAccess
                 ' An empty string means committed, and any failure is reported as a concurrency
                 ' conflict.
                 Return If(success, "", PrivaFen.MainLibalary.OsamaLibalary.DBConcurrencyMessage)
-            End Function)
+            End Function, values)
         ' With runAsync False the work runs on the caller's thread, and the result is wrapped in a
         ' finished task.
         Return If(runAsync, Task.Run(work), Task.FromResult(work()))

@@ -241,4 +241,173 @@ Partial Public Class SilaDataAccess
             End Select
         Next
     End Sub
+    ' Builds a parameterised UPDATE of table from values, keyed by keyColumns (the first takes
+    ' fatoraId, the second companyId) and by the column that extraParameter names after "@row"
+    ' (@rowDocumentType keys DocumentType). Only values of the table's writable columns are set, and
+    ' a key column never is. A value that is a SqlParameter (see AddFixedIntegerValues) keeps its
+    ' type; the others take their column's. The command holds its own closed connection to
+    ' connectionString. Nothing when the table is not in the database or no value is a writable
+    ' column of it.
+    Friend Shared Function CreateLegacyUpdateCommand(table As String, values As IDictionary(Of String, Object),
+                                                     fatoraId As Object, companyId As Object, connectionString As String,
+                                                     keyColumns As String(), extraParameter As SqlParameter) As SilaLegacyUpdateCommand
+        If keyColumns Is Nothing OrElse keyColumns.Length <> 2 Then Throw New ArgumentException("Two key columns are required.", "keyColumns")
+        If extraParameter Is Nothing OrElse Not extraParameter.ParameterName.StartsWith("@row", StringComparison.Ordinal) Then _
+            Throw New ArgumentException("The extra key parameter is named @row and its column.", "extraParameter")
+        Dim quotedTable = QuoteTableName(table)
+        Dim schema As DataTable
+        Using connection As New SqlConnection(connectionString)
+            connection.Open()
+            Using exists As New SqlCommand("SELECT OBJECT_ID(@table,N'U')", connection)
+                exists.Parameters.Add("@table", SqlDbType.NVarChar, 776).Value = quotedTable
+                If Convert.IsDBNull(exists.ExecuteScalar()) Then Return Nothing
+            End Using
+            Using schemaCommand As New SqlCommand("SELECT TOP(0) * FROM " & quotedTable, connection)
+                Using reader = schemaCommand.ExecuteReader(CommandBehavior.SchemaOnly Or CommandBehavior.KeyInfo)
+                    schema = reader.GetSchemaTable()
+                End Using
+            End Using
+        End Using
+        Dim keys As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
+            {keyColumns(0), fatoraId}, {keyColumns(1), companyId}, {extraParameter.ParameterName.Substring(4), extraParameter}}
+        Dim assignments As New List(Of String)
+        Dim conditions As New List(Of String)
+        Dim command As New SqlCommand()
+        For Each columnRow As DataRow In schema.Rows
+            Dim columnName = CStr(columnRow("ColumnName"))
+            Dim quotedColumn = "[" & columnName.Replace("]", "]]") & "]"
+            Dim value As Object = Nothing
+            If keys.TryGetValue(columnName, value) Then
+                Dim keyParameter = TryCast(value, SqlParameter)
+                If keyParameter Is Nothing Then
+                    keyParameter = command.Parameters.Add("@key" & conditions.Count.ToString(Globalization.CultureInfo.InvariantCulture),
+                        CType(Convert.ToInt32(columnRow("ProviderType"), Globalization.CultureInfo.InvariantCulture), SqlDbType))
+                    ApplyLegacyParameterShape(keyParameter, columnRow)
+                    keyParameter.Value = If(value, DBNull.Value)
+                Else
+                    command.Parameters.Add(keyParameter)
+                End If
+                conditions.Add(quotedColumn & "=" & keyParameter.ParameterName)
+                keys.Remove(columnName)
+            ElseIf values.TryGetValue(columnName, value) AndAlso
+                   Not (SchemaBoolean(columnRow, "IsIdentity") OrElse SchemaBoolean(columnRow, "IsAutoIncrement") OrElse
+                        SchemaBoolean(columnRow, "IsReadOnly") OrElse SchemaBoolean(columnRow, "IsRowVersion")) Then
+                Dim name = "@p" & assignments.Count.ToString(Globalization.CultureInfo.InvariantCulture)
+                Dim typed = TryCast(value, SqlParameter)
+                Dim parameter As SqlParameter
+                If typed Is Nothing Then
+                    parameter = command.Parameters.Add(name,
+                        CType(Convert.ToInt32(columnRow("ProviderType"), Globalization.CultureInfo.InvariantCulture), SqlDbType))
+                    ApplyLegacyParameterShape(parameter, columnRow)
+                Else
+                    parameter = command.Parameters.Add(name, typed.SqlDbType)
+                    value = typed.Value
+                End If
+                parameter.Value = If(value, DBNull.Value)
+                assignments.Add(quotedColumn & "=" & name)
+            End If
+        Next
+        ' A table without one of the key columns cannot be keyed, and is refused rather than updated whole.
+        If keys.Count > 0 Then
+            command.Dispose()
+            Throw New InvalidOperationException("لا يحتوي جدول الحفظ على حقول المفتاح.")
+        End If
+        If assignments.Count = 0 Then
+            command.Dispose()
+            Return Nothing
+        End If
+        command.CommandText = "UPDATE " & quotedTable & " SET " & String.Join(",", assignments) &
+                              " WHERE " & String.Join(" AND ", conditions)
+        command.Connection = New SqlConnection(connectionString)
+        Return New SilaLegacyUpdateCommand(command)
+    End Function
+
+    ' Runs commands in order in one serializable transaction of its own, once the header row of
+    ' rollbackRow (FatoraID, CompanyID, DocumentType), read with update locks, still equals
+    ' rollbackRow (SilaInvoiceDraftTools.RequireOriginalHeader). On a form that IsLegacyTable names,
+    ' a header with a ManufacturingBatchVersion above 0 is written inside the batch writer scope, as
+    ' the other writes to such a header are. beforeCommit, when given, runs last in the
+    ' transaction. After the commit rollbackRow holds the committed header, so a following call
+    ' compares against it, and committedHeader gets a copy of that row. Any failure rolls back and
+    ' returns False.
+    Friend Shared Function RunTransaction(rollbackRow As DataTable, fatoraId As Object, companyId As Object,
+                                          commands As List(Of SqlCommand), beforeCommit As Action(Of SqlConnection, SqlTransaction),
+                                          connectionString As String, baseType As Integer,
+                                          committedHeader As Action(Of DataRow)) As Boolean
+        If rollbackRow Is Nothing OrElse rollbackRow.Rows.Count <> 1 Then Return False
+        Dim saved As DataRow
+        Try
+            Using connection As New SqlConnection(connectionString)
+                connection.Open()
+                Using transaction = connection.BeginTransaction(IsolationLevel.Serializable)
+                    Try
+                        Dim current As New DataTable()
+                        Using read As New SqlCommand(
+                            "SELECT * FROM dbo.TblFatora WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@invoice AND CompanyID=@company AND DocumentType=@sheet",
+                            connection, transaction)
+                            read.Parameters.AddWithValue("@invoice", If(fatoraId, DBNull.Value))
+                            read.Parameters.AddWithValue("@company", If(companyId, DBNull.Value))
+                            read.Parameters.AddWithValue("@sheet", rollbackRow.Rows(0)("DocumentType"))
+                            Using adapter As New SqlDataAdapter(read)
+                                adapter.Fill(current)
+                            End Using
+                        End Using
+                        If current.Rows.Count <> 1 Then Throw New DBConcurrencyException("أعد تحميل المستند قبل الحفظ.")
+                        SilaInvoiceDraftTools.RequireOriginalHeader(rollbackRow.Rows(0), current.Rows(0))
+                        Dim batchWriter As IDisposable = Nothing
+                        Try
+                            If SilaManufacturingBatchService.IsLegacyTable(baseType) AndAlso
+                               current.Columns.Contains("ManufacturingBatchVersion") AndAlso
+                               Not current.Rows(0).IsNull("ManufacturingBatchVersion") AndAlso
+                               Convert.ToInt64(current.Rows(0)("ManufacturingBatchVersion"), Globalization.CultureInfo.InvariantCulture) > 0 AndAlso
+                               SilaManufacturingBatchService.SchemaAvailable(connection, transaction) Then
+                                batchWriter = SilaManufacturingBatchService.EnterBatchWriter(connection, transaction)
+                            End If
+                            For Each command As SqlCommand In commands
+                                command.Connection = connection
+                                command.Transaction = transaction
+                                command.ExecuteNonQuery()
+                            Next
+                            If beforeCommit IsNot Nothing Then beforeCommit(connection, transaction)
+                        Finally
+                            If batchWriter IsNot Nothing Then batchWriter.Dispose()
+                        End Try
+                        saved = ReadInvoiceHeaderWitness(connection, transaction, current.Rows(0))
+                        transaction.Commit()
+                    Catch
+                        Try : transaction.Rollback() : Catch : End Try
+                        Throw
+                    End Try
+                End Using
+            End Using
+        Catch ex As Exception
+            Return False
+        End Try
+        rollbackRow.Clear()
+        rollbackRow.ImportRow(saved)
+        If committedHeader IsNot Nothing Then committedHeader(saved)
+        Return True
+    End Function
+
+    ' Reads the batch columns that the manufacturing batch commands set on the header
+    ' (ManufacturingBatchVersion, ExpenseAllocationMode) back into original, for those it has.
+    Friend Shared Sub ReloadCommandDeclaredBatchVersionColumns(original As DataRow, connectionString As String)
+        Dim columns = {"ManufacturingBatchVersion", "ExpenseAllocationMode"}.
+            Where(Function(name) original.Table.Columns.Contains(name)).ToArray()
+        If columns.Length = 0 Then Return
+        Using connection As New SqlConnection(connectionString)
+            connection.Open()
+            Using command As New SqlCommand("SELECT " & String.Join(",", columns) &
+                                            " FROM dbo.TblFatora WHERE FatoraID=@invoice AND DocumentType=@sheet", connection)
+                command.Parameters.AddWithValue("@invoice", original("FatoraID"))
+                command.Parameters.AddWithValue("@sheet", original("DocumentType"))
+                Using reader = command.ExecuteReader()
+                    If Not reader.Read() Then Return
+                    For i = 0 To columns.Length - 1
+                        original(columns(i)) = reader.GetValue(i)
+                    Next
+                End Using
+            End Using
+        End Using
+    End Sub
 End Class

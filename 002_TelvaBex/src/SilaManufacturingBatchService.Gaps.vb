@@ -26,4 +26,19 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
         Next
         RefreshDraftCosts(con, tx, invoice, sheet, mode)
     End Sub
+    ''' <summary>
+    ''' True for the manufacturing memo (form type 14): its header is the legacy TblFatora row that
+    ''' the batch tables hang on, so a legacy write to it meets the batch writer guard.
+    ''' </summary>
+    Friend Shared Function IsLegacyTable(baseType As Integer) As Boolean
+        Return baseType = 14
+    End Function
+
+    ''' <summary>
+    ''' Called once a memo header write committed on the legacy path: the caller's header row takes
+    ''' the committed state, so its pending changes are accepted. A row not in a table is left as is.
+    ''' </summary>
+    Friend Shared Sub ObserveCommittedInvoiceHeader(original As DataRow)
+        If original IsNot Nothing AndAlso original.RowState <> DataRowState.Detached Then original.AcceptChanges()
+    End Sub
 End Class
