@@ -390,10 +390,10 @@ Partial Public Class SilaDataAccess
     End Function
 
     ' Reads the batch columns that the manufacturing batch commands set on the header
-    ' (ManufacturingBatchVersion, ExpenseAllocationMode) back into original, for those it has.
+    ' (ManufacturingBatchVersion, ExpenseAllocationMode) back into original, for those it has writable.
     Friend Shared Sub ReloadCommandDeclaredBatchVersionColumns(original As DataRow, connectionString As String)
         Dim columns = {"ManufacturingBatchVersion", "ExpenseAllocationMode"}.
-            Where(Function(name) original.Table.Columns.Contains(name)).ToArray()
+            Where(Function(name) original.Table.Columns.Contains(name) AndAlso Not original.Table.Columns(name).ReadOnly).ToArray()
         If columns.Length = 0 Then Return
         Using connection As New SqlConnection(connectionString)
             connection.Open()
