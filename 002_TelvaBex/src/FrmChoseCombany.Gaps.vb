@@ -40,8 +40,9 @@ Partial Public Class FrmChoseCombany
         show_company()
     End Sub
 
-    ''' <summary>Renames the focused company in the registry.</summary>
+    ''' <summary>Renames the focused company in the registry; online, the cloud administration does it.</summary>
     Private Sub BtnEditDB_Click(sender As Object, e As EventArgs) Handles BtnEditDB.Click
+        If SilaCloudRuntime.IsOnline Then OpenCloudAdministration() : Return
         Dim databaseName = FocusedCompanySupportValue("databasename")
         If databaseName = "" Then Return
         Using editor As New Frm_UpdateNameCompany()
@@ -53,8 +54,9 @@ Partial Public Class FrmChoseCombany
         show_company()
     End Sub
 
-    ''' <summary>Takes the focused company off the registry; its database stays on the server.</summary>
+    ''' <summary>Takes the focused company off the registry; its database stays on the server. Online, the cloud administration does it.</summary>
     Private Sub BtnDeleteDB_Click(sender As Object, e As EventArgs) Handles BtnDeleteDB.Click
+        If SilaCloudRuntime.IsOnline Then OpenCloudAdministration() : Return
         Dim databaseName = FocusedCompanySupportValue("databasename")
         If databaseName = "" OrElse XtraMessageBox.Show(Me, "حذف الشركة «" & FocusedCompanySupportValue("COMPANY") & "» من قائمة الشركات؟", "حذف الشركة",
                                                          MessageBoxButtons.YesNo, MessageBoxIcon.Warning) <> DialogResult.Yes Then Return
@@ -85,8 +87,13 @@ Partial Public Class FrmChoseCombany
     End Sub
 
     Private Sub BtnHelp_Click(sender As Object, e As EventArgs) Handles BtnHelp.Click
-        If Not TryPrepareCompanySelectionSupportIdentity() Then Return
-        ZaldaTorRuntime.Open(Me, ZaldaTorEntryPoint.Login, FocusedCompanySupportValue("databasename"), FocusedCompanySupportValue("COMPANY"))
+        If _companySelectionSupportOpening OrElse Not TryPrepareCompanySelectionSupportIdentity() Then Return
+        _companySelectionSupportOpening = True
+        Try
+            _companySelectionSupportLauncher.Invoke(Me, ZaldaTorEntryPoint.Login, FocusedCompanySupportValue("databasename"), FocusedCompanySupportValue("COMPANY"))
+        Finally
+            _companySelectionSupportOpening = False
+        End Try
     End Sub
 
     ''' <summary>Enter opens the focused company as a double-click does.</summary>

@@ -68,9 +68,16 @@ Partial Public Class FrmLogin
         End Using
     End Function
 
+    ''' <summary>False, with the load's connection message, while the login has no open database connection.</summary>
+    Private Function LoginConnectionOpen() As Boolean
+        If OBJ.SQLconn.State = ConnectionState.Open Then Return True
+        XtraMessageBox.Show(Me, "توجد مشكلة في الاتصال بقاعدة البيانات, الرجاء الإتصال بمسـؤول النظـام", "Error in Connection", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        Return False
+    End Function
+
     ''' <summary>Signs in when the user number and password match TblUser; otherwise stays on the password box.</summary>
     Private Sub BtnEnter_Click(sender As Object, e As EventArgs) Handles BtnEnter.Click
-        If _maintenanceStop OrElse UserNo.Text.Trim() = "" Then Return
+        If _maintenanceStop OrElse UserNo.Text.Trim() = "" OrElse Not LoginConnectionOpen() Then Return
         Dim stored = StoredUserPassword()
         If stored Is Nothing OrElse Not String.Equals(Convert.ToString(stored), UserPass.Text, StringComparison.Ordinal) Then
             Opacity = 1
@@ -96,6 +103,7 @@ Partial Public Class FrmLogin
 
     ''' <summary>Sets a new password for the user once the current one is confirmed.</summary>
     Private Sub BtnChangePass_Click(sender As Object, e As EventArgs) Handles BtnChangePass.Click
+        If Not LoginConnectionOpen() Then Return
         Dim stored = StoredUserPassword()
         If stored Is Nothing OrElse Not String.Equals(Convert.ToString(stored), UserPass.Text, StringComparison.Ordinal) Then
             XtraMessageBox.Show(Me, "أدخل رقم المستخدم وكلمة المرور الحالية أولًا", "تغيير كلمة المرور", MessageBoxButtons.OK, MessageBoxIcon.Warning)

@@ -137,6 +137,7 @@ Partial Public Class FrmMain
             AddHandler runtime.NotificationDue, AddressOf ReligiousRuntimeNotificationDue
             AddHandler runtime.DiagnosticChanged, AddressOf ReligiousRuntimeDiagnosticChanged
             _religiousRuntime = runtime
+            If _religiousToast Is Nothing Then _religiousToast = New FrmVelratoReligiousToast() With {.Owner = Me}
 
             Await runtime.InitializeAsync()
             If IsDisposed OrElse Disposing OrElse runtimeStartVersion <> _religiousRuntimeVersion OrElse _religiousRuntime IsNot runtime Then

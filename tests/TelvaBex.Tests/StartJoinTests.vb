@@ -1,0 +1,98 @@
+Imports System.Windows.Forms
+Imports TelvaBex
+
+' The login opens without a database server here: its load warns of the closed connection.
+Public Class StartJoinTests
+
+    ''' <summary>Runs act, closing and noting the caption of every other window opened meanwhile.</summary>
+    Private Shared Function Noting(keep As Form, act As Action) As List(Of String)
+        Dim opened As New List(Of String)
+        Using closer As New Timer With {.Interval = 100}
+            AddHandler closer.Tick, Sub()
+                                        For Each other In Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot keep).ToList()
+                                            opened.Add(other.Text)
+                                            other.Close()
+                                        Next
+                                    End Sub
+            closer.Start()
+            act()
+            Application.DoEvents()
+        End Using
+        Return opened
+    End Function
+
+    Private Shared Function ShownLogin() As FrmLogin
+        Dim login As New FrmLogin()
+        Noting(login, AddressOf login.Show)
+        ' Under Mono the load's connection warning leaves the form disabled; on Windows it returns enabled.
+        login.Enabled = True
+        Return login
+    End Function
+
+    Private Shared Sub Press(form As Form, name As String)
+        CType(form.Controls.Find(name, True).Single(), Button).PerformClick()
+    End Sub
+
+    Private Shared Function Field(form As Form, name As String) As DevExpress.XtraEditors.TextEdit
+        Return CType(form.Controls.Find(name, True).Single(), DevExpress.XtraEditors.TextEdit)
+    End Function
+
+    <Fact>
+    Public Sub NumberPadTypesIntoThePasswordAndDelTakesTheLastDigitBack()
+        Using login = ShownLogin()
+            Press(login, "Btn4")
+            Press(login, "Btn2")
+            Press(login, "BtnDel")
+            Press(login, "Btn7")
+            Assert.Equal("47", Field(login, "UserPass").Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ShowPassRevealsThePasswordAndHidesItAgain()
+        Using login = ShownLogin()
+            Dim pass = Field(login, "UserPass")
+            Press(login, "BtnShowPass")
+            Assert.False(pass.Properties.UseSystemPasswordChar)
+            Press(login, "BtnShowPass")
+            Assert.True(pass.Properties.UseSystemPasswordChar)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CloseCancelsTheLogin()
+        Using login = ShownLogin()
+            Press(login, "BtnClose")
+            Assert.Equal(DialogResult.Cancel, login.DialogResult)
+            Assert.False(login.Visible)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EnterWithoutAConnectionWarnsAndKeepsTheLoginOpen()
+        Using login = ShownLogin()
+            Field(login, "UserNo").Text = "1"
+            Dim opened = Noting(login, Sub() Press(login, "BtnEnter"))
+            Assert.Equal({"Error in Connection"}, opened)
+            Assert.True(login.Visible)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PriceCheckerOpensTheBarcodeReader()
+        Dim reader As String
+        Using f As New FrmBarcodeReader() : reader = f.Text : End Using
+        Using login = ShownLogin()
+            Assert.Equal({reader}, Noting(login, Sub() Press(login, "BtnPriceCheacker")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BackUpOpensTheBackupScreen()
+        Dim backup As String
+        Using f As New FrmBackup() : backup = f.Text : End Using
+        Using login = ShownLogin()
+            Assert.Equal({backup}, Noting(login, Sub() Press(login, "BtnBackUp")))
+        End Using
+    End Sub
+End Class
