@@ -95,4 +95,20 @@ Public Class StartJoinTests
             Assert.Equal({backup}, Noting(login, Sub() Press(login, "BtnBackUp")))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub CompanyEditOpensTheRenameScreenOnTheFocusedCompany()
+        Using selector As New FrmChoseCombany()
+            Noting(selector, AddressOf selector.Show)
+            selector.Enabled = True
+            selector.Controls.Find("SidebarTools", True).Single().Visible = True
+            Dim companies As New DataTable()
+            companies.Columns.Add("COMPANY") : companies.Columns.Add("databasename")
+            companies.Rows.Add("Shop", "Shop_db")
+            CType(selector.Controls.Find("GridControl1", True).Single(), DevExpress.XtraGrid.GridControl).DataSource = companies
+            Application.DoEvents()
+            Dim opened = Noting(selector, Sub() Press(selector, "BtnEditDB"))
+            Assert.Equal("تغيير بيانات النشــــــــــاط", opened.First())
+        End Using
+    End Sub
 End Class
