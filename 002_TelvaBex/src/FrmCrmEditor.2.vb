@@ -151,7 +151,7 @@ Partial Public Class FrmCrmEditor
         Dim items = TryCast(p.Tag, List(Of Tuple(Of LabelControl, BaseEdit)))
         If items Is Nothing Then Return
         ' At 144 DPI the scale is 1.5, so two field pairs per row need at least 1350 px of width.
-        Dim scale = p.DeviceDpi / 96.0F
+        Dim scale = DeviceDpiOf(p) / 96.0F
         Dim two = p.ClientSize.Width >= 900 * scale
         p.SuspendLayout()
         Try

@@ -121,7 +121,7 @@ Partial Public Class FrmFatora
     End Sub
     Private Sub BtnSidePanelRail_Paint(sender As Object, e As PaintEventArgs) Handles BtnSidePanelRail.Paint
         Dim b As SimpleButton = BtnSidePanelRail
-        Dim s As Double = b.DeviceDpi / 96
+        Dim s As Double = DeviceDpiOf(b) / 96
         ' The caption starts below the button's top area, scaled by DPI. At 96 DPI the top is 16 +
         ' 12 = 28 px and the bottom inset is 8. At 144 DPI (s = 1.5) they are 24 + 18 = 42 px and
         ' 12.

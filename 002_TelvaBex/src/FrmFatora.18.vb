@@ -338,7 +338,7 @@ Partial Public Class FrmFatora
                 If ReferenceEquals(c, colItemName) Then
                     ' Item name keeps at least 160 logical pixels, scaled by DPI. At 144 DPI this
                     ' is 240 px.
-                    desiredMin = Math.Max(desiredMin, CInt(160 * DeviceDpi / 96))
+                    desiredMin = Math.Max(desiredMin, CInt(160 * DeviceDpiOf(Me) / 96))
                 End If
                 Dim desiredMax As Integer = If(fit.BaseMax > 0 AndAlso fit.BaseMax < ideal, ideal, fit.BaseMax)
                 If desiredMax > 0 AndAlso desiredMin > desiredMax Then desiredMax = desiredMin

@@ -292,7 +292,7 @@ Partial Public Class FrmFatora
     Private Function EntrySaveColumnTargetWidth() As Integer
         ' the marble button widens the cell by 28 logical pixels beside the
         ' delete button
-        Return CInt((EntrySaveColumnWidth + If(EntryMarbleButtonShown(), 28, 0)) * DeviceDpi / 96)
+        Return CInt((EntrySaveColumnWidth + If(EntryMarbleButtonShown(), 28, 0)) * DeviceDpiOf(Me) / 96)
     End Function
 
     ' Re-fits the save column when its wanted width changed
@@ -383,7 +383,7 @@ Partial Public Class FrmFatora
         If cell.IsEmpty Then Return EntryGlyphKind.Delete
         Dim withMarble = EntryMarbleButtonShown()
         Dim stamp, marbleRegion As Rectangle
-        EntryGlyphRegions(cell, DeviceDpi, EntryCellIsOuterLeft(cell), withMarble, stamp, marbleRegion)
+        EntryGlyphRegions(cell, DeviceDpiOf(Me), EntryCellIsOuterLeft(cell), withMarble, stamp, marbleRegion)
         ' A click on the marble part of a row that has no marble glyph hits nothing, rather than
         ' delete.
         If withMarble AndAlso marbleRegion.Contains(location) Then
@@ -431,14 +431,14 @@ Partial Public Class FrmFatora
         Dim deleteRegion, marbleRegion As Rectangle
         ' The split follows whether the button is shown, not this row, so the delete glyph keeps
         ' the same place on every row.
-        EntryGlyphRegions(e.Bounds, DeviceDpi, EntryCellIsOuterLeft(e.Bounds), marbleVisible, deleteRegion, marbleRegion)
+        EntryGlyphRegions(e.Bounds, DeviceDpiOf(Me), EntryCellIsOuterLeft(e.Bounds), marbleVisible, deleteRegion, marbleRegion)
         Dim palette = SvgPaletteHelper.GetSvgPalette(GridControl1.LookAndFeel, ObjectState.Normal)
         If deleteReady AndAlso deleteImage IsNot Nothing Then
-            Dim deleteSquare = EntryGlyphSquare(deleteRegion, DeviceDpi)
+            Dim deleteSquare = EntryGlyphSquare(deleteRegion, DeviceDpiOf(Me))
             If Not deleteSquare.IsEmpty Then e.Cache.DrawSvgImage(deleteImage, deleteSquare, palette)
         End If
         If marbleImage IsNot Nothing Then
-            Dim marbleSquare = EntryGlyphSquare(marbleRegion, DeviceDpi)
+            Dim marbleSquare = EntryGlyphSquare(marbleRegion, DeviceDpiOf(Me))
             If Not marbleSquare.IsEmpty Then
                 If EntryRowHasMarbleGroup(e.RowHandle) Then
                     e.Cache.DrawSvgImage(marbleImage, marbleSquare, palette)

@@ -426,7 +426,7 @@ Partial Public Class FrmFatora
     ' anchored.
     Private Sub BuildElasticLayout()
         ' 96 dpi is scale 1.0, and 144 dpi gives 1.5.
-        Dim scale As Double = DeviceDpi / 96
+        Dim scale As Double = DeviceDpiOf(Me) / 96
         ' The baseline is GroupControl11's width when the layout is built. Before it has a size,
         ' 1013 px scaled by DPI is used, for example 1520 at 150%.
         _elasticDesignWidth = If(GroupControl11.Width > 0, GroupControl11.Width, CInt(1013 * scale))
@@ -510,7 +510,7 @@ Partial Public Class FrmFatora
     Private Function ElasticExtra(hostWidth As Integer) As Integer
         ' An unsized host (zero or negative width) never widens anything.
         If hostWidth <= 0 Then Return 0
-        Dim scale As Double = DeviceDpi / 96
+        Dim scale As Double = DeviceDpiOf(Me) / 96
         Dim spare As Integer = hostWidth - _elasticDesignWidth
         ' Spare width up to 6 px, scaled by DPI, is ignored. At 96 dpi with a design width of
         ' 1013, a host of 1018 gives 0 and a host of 1030 gives 17. At 150% the threshold is 9 px.

@@ -90,7 +90,7 @@ Partial Public Class FrmFatora
         Dim fnt As Font = If(txt IsNot Nothing, txt.Properties.Appearance.Font, c.Font)
         Return TextRenderer.MeasureText(sample, fnt,
             New Size(Integer.MaxValue, Integer.MaxValue),
-            TextFormatFlags.NoPadding Or TextFormatFlags.SingleLine).Width + CInt(16 * Math.Max(1, c.DeviceDpi / 96))
+            TextFormatFlags.NoPadding Or TextFormatFlags.SingleLine).Width + CInt(16 * Math.Max(1, DeviceDpiOf(c) / 96))
     End Function
 
     ''' <summary>
@@ -263,7 +263,7 @@ Partial Public Class FrmFatora
     Private Function TotalsStateKey(gw As Integer) As String
         ' The cash text is part of the key only while the field is visible, so edits to a hidden
         ' cash field start no pass.
-        Return gw & "|" & SidePanelBottom.Height & "|" & Sheet_Fatora_POS & "|" & DeviceDpi & "|" &
+        Return gw & "|" & SidePanelBottom.Height & "|" & Sheet_Fatora_POS & "|" & DeviceDpiOf(Me) & "|" &
             LabelSysCurrName.Text & "|" & LabelBottom.Text & "|" & TxtUserKhazenaQema.Visible &
             "|" & If(TxtUserKhazenaQema.Visible, TxtUserKhazenaQema.Text, String.Empty)
     End Function
@@ -324,7 +324,7 @@ Partial Public Class FrmFatora
         SetRedraw(GroupTotal, False)
         Try
             If _totalsAtoms Is Nothing Then BuildTotalsAtoms()
-            Dim s = Math.Max(1, DeviceDpi / 96)
+            Dim s = Math.Max(1, DeviceDpiOf(Me) / 96)
             Dim M = CInt(10 * s)
             Dim gapV = CInt(6 * s)
             Dim gapH = CInt(10 * s)

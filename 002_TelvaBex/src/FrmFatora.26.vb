@@ -470,7 +470,7 @@ Partial Public Class FrmFatora
 
         ' The minimum is given at 96 DPI and scaled to the form's DPI, for example 28 at 144 DPI
         ' gives 42. The height is only ever raised, never lowered.
-        Dim minimumHeight = CInt(Decimal.Divide(InvoiceMinimumRowHeight * DeviceDpi, 96))
+        Dim minimumHeight = CInt(Decimal.Divide(InvoiceMinimumRowHeight * DeviceDpiOf(Me), 96))
         If GridView1.RowHeight < minimumHeight Then
             GridView1.RowHeight = minimumHeight
         End If

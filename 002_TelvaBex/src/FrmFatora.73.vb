@@ -157,7 +157,7 @@ Partial Public Class FrmFatora
         If OrderWorkflowLayout.RowCount = requiredRows Then Return
 
         ' Logical pixels are scaled by DPI. For example, 40 at 144 dpi becomes 60.
-        Dim dpiScale = DeviceDpi / 96.0F
+        Dim dpiScale = DeviceDpiOf(Me) / 96.0F
         Dim badges = New LabelControl() {OrderWfFulfilBadge, OrderWfBillBadge, OrderWfStateBadge}
         ' Columns of visible buttons are collected before any badge moves. When wrapped, badge i
         ' goes under the i-th visible button column. Badges beyond the number of buttons fall back
@@ -203,7 +203,7 @@ Partial Public Class FrmFatora
     End Sub
 
     Private Sub FitOrderWorkflowItems(compact As Boolean)
-        Dim dpiScale = DeviceDpi / 96.0F
+        Dim dpiScale = DeviceDpiOf(Me) / 96.0F
         For Each ctl As Control In OrderWorkflowLayout.Controls
             If Not ctl.Visible Then Continue For
 
@@ -231,7 +231,7 @@ Partial Public Class FrmFatora
     ''' الحشوة موجبة دائمًا ليبقى كل زر داخل إطار تجميعه.
     ''' </summary>
     Private Sub ApplyOrderWorkflowGroupMargins(outerGap As Integer, frameInflate As Integer)
-        Dim dpiScale = DeviceDpi / 96.0F
+        Dim dpiScale = DeviceDpiOf(Me) / 96.0F
         Dim outerMargin = CInt(outerGap * dpiScale)
         ' Stored for OrderWfGroupFrames, so frames drawn at paint time match the margins set here.
         _orderWfFrameInflate = CInt(frameInflate * dpiScale)

@@ -40,7 +40,7 @@ Partial Public Class FrmFatora
 
     Private Function ExpenseUiDpi() As Integer
         ' A DeviceDpi of zero or less is treated as 96.
-        Return If(DeviceDpi <= 0, 96, DeviceDpi)
+        Return If(DeviceDpiOf(Me) <= 0, 96, DeviceDpiOf(Me))
     End Function
 
     Private Function ExpenseScale(value96 As Integer) As Integer

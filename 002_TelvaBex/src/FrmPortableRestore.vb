@@ -43,7 +43,7 @@ Partial Public Class FrmPortableRestore
         passwordLabel.Visible = Not administrationVerified
         ' The row height scales with DPI: 44 at 96 DPI, 66 at 144 DPI.
         restoreLayout.RowStyles(2).Height =
-            If(administrationVerified, 0.0F, CSng((44 * DeviceDpi) / 96))
+            If(administrationVerified, 0.0F, CSng((44 * DeviceDpiOf(Me)) / 96))
     End Sub
     Private Sub ShowStatus(message As String, failed As Boolean)
         ' This can run after an await, when the form may already be disposed.

@@ -114,7 +114,7 @@ Public Class FrmSilaReminderToast
 
         ' Falls back to the primary screen when the owner is missing or disposed.
         Dim targetScreen = If(_ownerForm Is Nothing OrElse _ownerForm.IsDisposed, Screen.PrimaryScreen, Screen.FromControl(_ownerForm))
-        Bounds = GetBounds(targetScreen.WorkingArea, DeviceDpi)
+        Bounds = GetBounds(targetScreen.WorkingArea, DeviceDpiOf(Me))
         If Not Visible Then
             If _ownerForm Is Nothing OrElse _ownerForm.IsDisposed Then
                 Show()

@@ -55,7 +55,7 @@ Public Class FrmVelratoReligiousToast
         fadeTimer.Stop()
         Opacity = 1.0
         Dim targetScreen As Screen = If(owner Is Nothing OrElse owner.IsDisposed, Screen.PrimaryScreen, Screen.FromControl(owner))
-        Bounds = SilaReligiousToastLayoutPolicy.GetBounds(targetScreen.WorkingArea, DeviceDpi)
+        Bounds = SilaReligiousToastLayoutPolicy.GetBounds(targetScreen.WorkingArea, DeviceDpiOf(Me))
 
         ' An already visible toast is reused: only its text, position and timer are refreshed.
         If Not Visible Then

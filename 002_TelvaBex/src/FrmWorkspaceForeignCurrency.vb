@@ -181,7 +181,7 @@ Public Class FrmWorkspaceForeignCurrency
         ' last bound commands at the current DPI.
         If _closing OrElse IsDisposed OrElse Disposing OrElse myWork Is Nothing OrElse myWork.IsDisposed OrElse displayModule Is Nothing Then Return
         _displayedModule = displayModule
-        myWork.BindQuickNew(_myWorkCommands.Build(displayModule, DeviceDpi))
+        myWork.BindQuickNew(_myWorkCommands.Build(displayModule, DeviceDpiOf(Me)))
     End Sub
 
     Private Sub myWork_CommandRequested(ByVal commandKey As String) Handles myWork.CommandRequested

@@ -106,7 +106,7 @@ Partial Public Class FrmWorkspaceModuleHub
 
         ' The current DeviceDpi is passed in, so the quick-new entries are built for the monitor
         ' the form is on.
-        Me.myWork.BindQuickNew(Me._myWorkCommands.Build(Me.ModuleDefinition, MyBase.DeviceDpi))
+        Me.myWork.BindQuickNew(Me._myWorkCommands.Build(Me.ModuleDefinition, DeviceDpiOf(Me)))
     End Sub
 
     Private Sub myWork_CommandRequested(commandKey As String) Handles myWork.CommandRequested

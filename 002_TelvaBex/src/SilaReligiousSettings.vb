@@ -170,8 +170,8 @@ Public NotInheritable Class SilaReligiousPanelLayoutPolicy
     ''' sizes are never scaled down.
     ''' </summary>
     Private Shared Function GetDpi(control As Control) As Integer
-        If control Is Nothing OrElse control.DeviceDpi <= 0 Then Return 96
-        Return Math.Max(96, control.DeviceDpi)
+        If control Is Nothing OrElse DeviceDpiOf(control) <= 0 Then Return 96
+        Return Math.Max(96, DeviceDpiOf(control))
     End Function
 End Class
 Public NotInheritable Class SilaReligiousNextPrayer

@@ -54,7 +54,7 @@ Public NotInheritable Class SilaReportFilterPresentation
         PinStateChanged(_pin, EventArgs.Empty)
         ' The scale is the largest of 1, DPI/96 and top padding/8. At 144 DPI it is 1.5, so the
         ' sidebar becomes 576 and the minimum results width 240.
-        _layoutScale = {1, drawer.DeviceDpi / 96.0, drawer.Padding.Top / 8.0}.Max()
+        _layoutScale = {1, DeviceDpiOf(drawer) / 96.0, drawer.Padding.Top / 8.0}.Max()
         For Each editor In Editors(root)
             AddHandler editor.Item2.EditValueChanged, AddressOf FilterChanged
         Next

@@ -160,7 +160,7 @@ Public Class UcCrmDealBoard
     Private Function S(ByVal value As Single) As Integer
         ' The scale factor never goes below 1, so on a 144 DPI screen S(12) is 18 while below 96
         ' DPI it stays 12.
-        Return CInt(value * Math.Max(1.0F, DeviceDpi / 96.0F))
+        Return CInt(value * Math.Max(1.0F, DeviceDpiOf(Me) / 96.0F))
     End Function
 
     Private Function CardHeight() As Integer

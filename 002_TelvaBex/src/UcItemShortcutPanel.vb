@@ -408,7 +408,7 @@ Public Class UcItemShortcutPanel
                 ' Largest press-to-release travel still counted as a tap: the smaller of 12 px
                 ' scaled to DPI and a quarter of the tile height. At 96 DPI with 92 px tiles this
                 ' is min(12, 23) = 12, so up to 144 squared px.
-                Dim subPixelTravel = Math.Min(CInt(12.0 * GridItems.DeviceDpi / 96.0),
+                Dim subPixelTravel = Math.Min(CInt(12.0 * DeviceDpiOf(GridItems) / 96.0),
                                               Math.Max(1, TileViewItems.OptionsTiles.ItemSize.Height \ 4))
                 ' Accepted only if press and release land on the same positive item ID and the
                 ' travel stayed within the threshold.
@@ -692,7 +692,7 @@ Public Class UcItemShortcutPanel
         End If
         ' Falls back to 16 px scaled to DPI when no horizontal scroll bar exists yet. At 144 DPI
         ' this is 24 px.
-        Return CInt(16 * Me.DeviceDpi / 96)
+        Return CInt(16 * DeviceDpiOf(Me) / 96)
     End Function
 
     ''' <summary>يقيس شريط الفروع قياسًا مباشرًا غير معتمد على الرسم أو الهاندل.</summary>
@@ -714,9 +714,9 @@ Public Class UcItemShortcutPanel
                 End With
             End If
             Dim scrollBarGap = If(hasOverflow,
-                                  PageStripScrollBarThickness() + CInt(PageStripScrollGapBaseHeight * Me.DeviceDpi / 96), 0)
+                                  PageStripScrollBarThickness() + CInt(PageStripScrollGapBaseHeight * DeviceDpiOf(Me) / 96), 0)
             ' At 96 DPI the strip is 36 px, or 36 + 16 + 3 = 55 px when a scroll bar is needed.
-            Dim stripHeight = CInt(PageStripBaseHeight * Me.DeviceDpi / 96) + scrollBarGap
+            Dim stripHeight = CInt(PageStripBaseHeight * DeviceDpiOf(Me) / 96) + scrollBarGap
             If PageStripBand.Height <> stripHeight Then PageStripBand.Height = stripHeight
             ' يظل الفراغ أسفل الشرائح في حالة التمرير، مع إبقاء العلبتين في زمن واحد.
             Dim desiredChipPadding As New Padding(8, 3, 8, 2 + scrollBarGap)

@@ -70,7 +70,7 @@ Friend Class UcSilaFinalAccountSides
             Exit Sub
         End If
 
-        Dim dpiScale As Double = StatementViewport.DeviceDpi / 96.0
+        Dim dpiScale As Double = DeviceDpiOf(StatementViewport) / 96.0
         Dim sheetWidth As Integer = Math.Min(CInt(StatementReadingWidth * dpiScale), StatementViewport.ClientSize.Width)
         If sheetWidth <= 0 Then
             Exit Sub
@@ -453,7 +453,7 @@ Friend Class UcSilaFinalAccountSides
             Exit Sub
         End If
 
-        Dim dpiScale As Double = StatementTree.DeviceDpi / 96.0
+        Dim dpiScale As Double = DeviceDpiOf(StatementTree) / 96.0
         If _widestAmountPixels < 0 Then
             ' Amounts are measured in the largest row font, the header font, so every row fits.
             Dim amountFont As Font = LevelFont(StatementTree.Appearance.Row.Font.SizeInPoints + 1.5F, True)

@@ -713,7 +713,7 @@ Partial Public Class UcSilaReligiousPanelHorizontal
         If layoutRoot Is Nothing OrElse layoutRoot.RowStyles.Count < 5 Then Return
         ' Width is converted to 96-DPI units, and a DPI below 96 is treated as 96. For example,
         ' 570 px at 144 DPI is 380 logical units, which is compact.
-        Dim logicalWidth = Me.Width * 96.0R / Math.Max(96, Me.DeviceDpi)
+        Dim logicalWidth = Me.Width * 96.0R / Math.Max(96, DeviceDpiOf(Me))
         SetCompactPresentation(logicalWidth < 400.0R)
     End Sub
 

@@ -155,7 +155,7 @@ Partial Public Class UcSilaWorkspaceHome
     Private Function WorkspaceScale() As Single
         ' The larger of the DPI ratio and the font ratio to 9pt wins. Example: 120 DPI gives 1.25,
         ' and an 11pt font at 96 DPI gives about 1.22, so 1.25 is used.
-        Return Math.Max(CSng(DeviceDpi / 96), Font.SizeInPoints / 9.0F)
+        Return Math.Max(CSng(DeviceDpiOf(Me) / 96), Font.SizeInPoints / 9.0F)
     End Function
 
     Private Sub LayoutUtilitySurface()

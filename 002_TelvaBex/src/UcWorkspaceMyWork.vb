@@ -324,7 +324,7 @@ Public Class UcWorkspaceMyWork
             Exit Sub
         End If
 
-        Dim scaleFactor As Double = If(Me.DeviceDpi > 0, Me.DeviceDpi, 96) / 96.0
+        Dim scaleFactor As Double = If(DeviceDpiOf(Me) > 0, DeviceDpiOf(Me), 96) / 96.0
         ' An empty list still reserves two rows so the empty text has room. The height never grows
         ' past 8 rows; longer lists scroll.
         Dim visibleRows As Integer = If(rowCount <= 0, 2, Math.Min(rowCount, MaximumQuickRows))
@@ -455,7 +455,7 @@ Public Class UcWorkspaceMyWork
             Me.gcOrderQueues.EndUpdate()
         End Try
 
-        Dim scaleFactor As Double = If(Me.DeviceDpi > 0, Me.DeviceDpi, 96) / 96.0
+        Dim scaleFactor As Double = If(DeviceDpiOf(Me) > 0, DeviceDpiOf(Me), 96) / 96.0
         Dim visibleRows As Integer = Math.Min(rowCount, MaximumOrderQueueRows)
         ' The panel height is the title plus the rows plus 6. At 96 DPI with RowHeight 32, a title
         ' of 36 and 4 rows: 36+34×4+6 = 178. At most 6 rows are counted.

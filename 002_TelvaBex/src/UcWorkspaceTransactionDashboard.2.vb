@@ -146,7 +146,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
 
     Private Function ScaleLogical(value As Integer) As Integer
         ' A DeviceDpi of zero falls back to 96, so the value is left unscaled.
-        Dim dpi As Integer = If(DeviceDpi > 0, DeviceDpi, 96)
+        Dim dpi As Integer = If(DeviceDpiOf(Me) > 0, DeviceDpiOf(Me), 96)
         ' For example, 248 at 120 dpi gives 310. Math.Max keeps the result at least 1, so a table
         ' height never collapses to zero.
         Return Math.Max(1, CInt(value * dpi / 96.0))

@@ -272,7 +272,7 @@ Public NotInheritable Class VelratoInventoryReportFooterPresenter
     Private Function Scaled(ByVal value As Integer) As Integer
         ' Scales by DPI, rounding up and returning at least 1. At 120 DPI, 6 becomes Ceiling(7.5)
         ' = 8.
-        Return Math.Max(1, CInt(Math.Ceiling(CDbl(value) * _host.DeviceDpi / 96.0R)))
+        Return Math.Max(1, CInt(Math.Ceiling(CDbl(value) * DeviceDpiOf(_host) / 96.0R)))
     End Function
 
     Private Function TextSize(ByVal text As String, ByVal font As Font) As Size

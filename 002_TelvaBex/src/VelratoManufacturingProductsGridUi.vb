@@ -190,7 +190,7 @@ Public NotInheritable Class VelratoManufacturingProductsGridUi
     ''' as 1.
     ''' </summary>
     Public Function ReadableHeightForRows(rows As Integer) As Integer
-        Dim dpi = If(DeviceDpi > 0, DeviceDpi, 96)
+        Dim dpi = If(DeviceDpiOf(Me) > 0, DeviceDpiOf(Me), 96)
         Dim rowHeight = Math.Max(_view.RowHeight, CInt(Math.Ceiling(29 * dpi / 96.0)))
         Dim gridChrome = CInt(Math.Ceiling(76 * dpi / 96.0))
         Dim viewInfo = TryCast(_view.GetViewInfo(), GridViewInfo)
@@ -657,7 +657,7 @@ Public NotInheritable Class VelratoManufacturingProductsGridUi
         _fitting = True
 
         Try
-            Dim dpi = If(DeviceDpi > 0, DeviceDpi, 96)
+            Dim dpi = If(DeviceDpiOf(Me) > 0, DeviceDpiOf(Me), 96)
             ' Base sizes are at 96 DPI. For example, at 144 DPI rows become 39 px and headers 36
             ' px.
             _view.RowHeight = CInt(Math.Round(26 * dpi / 96.0))
@@ -758,7 +758,7 @@ Public NotInheritable Class VelratoManufacturingProductsGridUi
     Private Function PresentationKey() As String
         Dim result = New System.Text.StringBuilder(160)
 
-        result.Append(If(DeviceDpi > 0, DeviceDpi, 96)).Append("|").Append(_canViewCosts).Append("|").Append(_hasExpenses).Append("|").Append(_expiryEnabled)
+        result.Append(If(DeviceDpiOf(Me) > 0, DeviceDpiOf(Me), 96)).Append("|").Append(_canViewCosts).Append("|").Append(_hasExpenses).Append("|").Append(_expiryEnabled)
 
         result.Append("|").Append(_mode.SelectedIndex).Append("|").Append(_rows.Count).Append("|").Append(_grid.ClientSize.Width).Append("x").Append(_grid.ClientSize.Height)
 

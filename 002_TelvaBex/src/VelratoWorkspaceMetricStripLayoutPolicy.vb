@@ -74,7 +74,7 @@ Public NotInheritable Class VelratoWorkspaceMetricStripLayoutPolicy
     End Sub
 
     Private Shared Function ScaleLogical(control As Control, value As Integer) As Integer
-        Dim dpi As Integer = If(control.DeviceDpi > 0, control.DeviceDpi, 96)
+        Dim dpi As Integer = If(DeviceDpiOf(control) > 0, DeviceDpiOf(control), 96)
         Return Math.Max(1, CInt(Math.Ceiling(value * (dpi / 96.0R))))
     End Function
 End Class

@@ -27,7 +27,7 @@ Public NotInheritable Class VelratoWorkspaceRibbonLayoutPolicy
 
         Dim hostWidth As Integer = Math.Max(1, host.ClientSize.Width)
         ' DPI below 96 is treated as 96, so heights never scale below their logical values.
-        Dim dpi As Integer = Math.Max(96, host.DeviceDpi)
+        Dim dpi As Integer = Math.Max(96, DeviceDpiOf(host))
         Dim skinName As String = DevExpress.LookAndFeel.UserLookAndFeel.Default.ActiveSkinName
         Dim state = LayoutStates.GetOrCreateValue(ribbon)
         ' Matches also compares the live ribbon and host heights and the dock. If anything else

@@ -71,7 +71,7 @@ Public NotInheritable Class VelratoWorkspaceRibbonReducePolicy
     Private Shared Function BuildReduceFingerprint(ByVal ribbon As RibbonControl) As String
         Dim parts As New List(Of String)()
         ' The DPI is floored at 96, so lower reported values give the same fingerprint.
-        parts.Add("dpi" & Math.Max(96, ribbon.DeviceDpi).ToString(CultureInfo.InvariantCulture))
+        parts.Add("dpi" & Math.Max(96, DeviceDpiOf(ribbon)).ToString(CultureInfo.InvariantCulture))
         For Each page As RibbonPage In ribbon.Pages
             If page Is Nothing Then Continue For
             parts.Add("p:" & If(page.Name, String.Empty))
