@@ -102,7 +102,7 @@ Partial Public Class FrmMarbleEditor
     ''' <summary>
     ''' ReadOnly fixes only the list reference. Items can still be added or removed.
     ''' </summary>
-    Private ReadOnly _lines As List(Of LineState)
+    Private ReadOnly _lines As New List(Of LineState)()
     Private _current As LineState
     Private _opened As LineState
     Private _lineRows As DataTable
@@ -110,11 +110,11 @@ Partial Public Class FrmMarbleEditor
     ''' <summary>
     ''' A HashSet keeps each Guid once, so adding the same line twice has no effect.
     ''' </summary>
-    Private ReadOnly _touched As HashSet(Of Guid)
+    Private ReadOnly _touched As New HashSet(Of Guid)()
     ''' <summary>
     ''' A HashSet keeps each Guid once, so applying to the same line twice is recorded once.
     ''' </summary>
-    Private ReadOnly _applied As HashSet(Of Guid)
+    Private ReadOnly _applied As New HashSet(Of Guid)()
     Private _applyNote As String
 
     ''' <summary>
@@ -163,7 +163,7 @@ Partial Public Class FrmMarbleEditor
     ''' Keyed by Guid, so each key holds at most one snapshot. Storing a second snapshot under the
     ''' same key with Add throws, so replacing one needs the indexer.
     ''' </summary>
-    Private ReadOnly _snapshots As Dictionary(Of Guid, OperationSnapshot)
+    Private ReadOnly _snapshots As New Dictionary(Of Guid, OperationSnapshot)()
     ''' <summary>
     ''' The leading space keeps the suffix apart from the name it is appended to.
     ''' </summary>

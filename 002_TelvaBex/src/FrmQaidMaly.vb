@@ -238,7 +238,7 @@ Partial Public Class FrmQaidMaly
     ''' again, while entries can still be added, replaced and removed. There is no initializer here,
     ''' so it stays Nothing unless a constructor assigns it.
     ''' </summary>
-    Private ReadOnly _qaidLegacyOpenings As Dictionary(Of Long, VelratoQaidLineDraft)
+    Private ReadOnly _qaidLegacyOpenings As New Dictionary(Of Long, VelratoQaidLineDraft)()
     Private _qaidLegacyOpeningSource As String
     Private _qaidDoneMemoQaidID As Long
     Private _qaidDoneMemoValue As Boolean

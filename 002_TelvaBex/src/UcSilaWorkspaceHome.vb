@@ -105,16 +105,16 @@ Partial Public Class UcSilaWorkspaceHome
     ''' ReadOnly fixes the list references once construction ends. The lists' contents can still be
     ''' added to, removed from or reordered.
     ''' </summary>
-    Private ReadOnly _allModules As List(Of VelratoWorkspaceModuleDefinition)
-    Private ReadOnly _modules As List(Of VelratoWorkspaceModuleDefinition)
-    Private ReadOnly _personalShortcuts As List(Of SilaWorkspaceShortcutDefinition)
+    Private ReadOnly _allModules As New List(Of VelratoWorkspaceModuleDefinition)()
+    Private ReadOnly _modules As New List(Of VelratoWorkspaceModuleDefinition)()
+    Private ReadOnly _personalShortcuts As New List(Of SilaWorkspaceShortcutDefinition)()
     Private Const AppsSurfaceMaximumWidth As Integer = 1180
     Private Const ShortcutSurfaceHeight As Integer = 162
     ''' <summary>
     ''' Both dictionaries are ReadOnly references whose entries can still change. Lookups depend on
     ''' how SvgImage compares as a key.
     ''' </summary>
-    Private ReadOnly _sourceImages As Dictionary(Of DevExpress.Utils.Svg.SvgImage, Image)
+    Private ReadOnly _sourceImages As New Dictionary(Of DevExpress.Utils.Svg.SvgImage, Image)()
     Private _sourceImagePalette As String
     Private _layingOutApps As Boolean
     Private _appsLayoutQueued As Boolean
@@ -145,7 +145,7 @@ Partial Public Class UcSilaWorkspaceHome
     ''' A missing key and a False value are different states here. TryGetValue or ContainsKey
     ''' separates them, and the indexer throws for a missing key.
     ''' </summary>
-    Private ReadOnly _collapsedSections As Dictionary(Of String, Boolean)
+    Private ReadOnly _collapsedSections As New Dictionary(Of String, Boolean)()
     Private _sectionExpandedSvg As SvgImage
     Private _sectionCollapsedSvg As SvgImage
     ''' <summary>
@@ -173,7 +173,7 @@ Partial Public Class UcSilaWorkspaceHome
     Private _myDayLayoutQueued As Boolean
     Private _myDayListCapped As Boolean
     Private _myDayCountBaseWidth As Integer
-    Private ReadOnly _myDayAllowedKeys As HashSet(Of String)
+    Private ReadOnly _myDayAllowedKeys As New HashSet(Of String)()
     Private _myDayDocumentRows As List(Of SilaWorkspaceMyDaySummaryRow)
     Private _myDayAlertCount As Integer
     ''' <summary>
@@ -191,7 +191,7 @@ Partial Public Class UcSilaWorkspaceHome
     Private _myDayAlertsSvg As SvgImage
     Private _myDayLastSvg As SvgImage
     Private _myDayIconPalette As String
-    Private ReadOnly _myDayIconImages As Dictionary(Of SvgImage, Image)
+    Private ReadOnly _myDayIconImages As New Dictionary(Of SvgImage, Image)()
     Private _visibleGroupShortcutCount As Integer
     Private _visiblePersonalShortcutCount As Integer
 End Class
