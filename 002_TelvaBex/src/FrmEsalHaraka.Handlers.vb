@@ -1,5 +1,5 @@
-' The receipt movement report's load, reset, print and grid events, handled as the sibling
-' movement reports handle theirs.
+' The receipt movement report's load, closing, reset, print and grid events, handled as the
+' sibling movement reports handle theirs.
 Partial Public Class FrmEsalHaraka
 
     Private Sub FrmEsalHaraka_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -49,6 +49,14 @@ Partial Public Class FrmEsalHaraka
         report.docViewer.Refresh()
         report.DocumentTitel = Text
         report.ShowDialog()
+    End Sub
+
+    Private Sub FrmEsalHaraka_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+        ' The number hook is let go at closing: a report shown as a dialog is not disposed when it
+        ' closes, and the hook's shared settings handler would keep it alive. Shown attaches it again.
+        If e.Cancel OrElse _receiptNumberGrid Is Nothing Then Exit Sub
+        _receiptNumberGrid.Dispose()
+        _receiptNumberGrid = Nothing
     End Sub
 
     Private Sub GridControl1_DataSourceChanged(sender As Object, e As EventArgs) Handles GridControl1.DataSourceChanged

@@ -2,7 +2,7 @@ Imports DevExpress.XtraEditors
 Imports DevExpress.XtraGrid.Views.Base
 Imports DevExpress.XtraGrid.Views.Grid
 
-' The count memo's quick filters and the grid's row filter, save-state text and colours.
+' The count memo's quick filters and the grid's row filter, save-state text and row and cell colours.
 Partial Public Class FrmItemJardMemo
 
     Private Sub QuickFilter_CheckedChanged(sender As Object, e As EventArgs) Handles FilterAll.CheckedChanged, FilterUncounted.CheckedChanged, FilterCounted.CheckedChanged, FilterShortage.CheckedChanged, FilterSurplus.CheckedChanged, FilterMatched.CheckedChanged, FilterMoved.CheckedChanged
@@ -68,6 +68,21 @@ Partial Public Class FrmItemJardMemo
             Dim diff As Decimal = Dec(GridView1.GetDataRow(e.RowHandle), e.Column.FieldName)
             If diff < 0 Then e.Appearance.ForeColor = Color.Firebrick Else If diff > 0 Then e.Appearance.ForeColor = Color.SeaGreen
         End If
+    End Sub
+
+    ''' <summary>A line whose item moved after its count stands out for a recount; other counted lines take a light tint.</summary>
+    Private Sub GridView1_RowStyle(sender As Object, e As RowStyleEventArgs) Handles GridView1.RowStyle
+        If e.RowHandle < 0 Then Return
+        Dim row As DataRow = GridView1.GetDataRow(e.RowHandle)
+        If row Is Nothing OrElse row.RowState = DataRowState.Deleted Then Return
+        If Dec(row, "MovementAfterCount") <> 0 Then
+            e.Appearance.BackColor = Color.LemonChiffon
+        ElseIf Dec(row, "JardDone") = 1 Then
+            e.Appearance.BackColor = Color.Honeydew
+        Else
+            Return
+        End If
+        VelratoWorkspaceThemeHelper.ApplySemanticAppearance(e.Appearance)
     End Sub
 
 End Class

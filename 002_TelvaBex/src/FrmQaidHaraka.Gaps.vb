@@ -26,21 +26,34 @@ Partial Public Class FrmQaidHaraka
     End Sub
 
     ''' <summary>
-    ''' Recomputes the stored balance of every account in the movement shown, then searches again
-    ''' so the report reads the fresh balances.
+    ''' Recomputes, on the worker, the stored balance of every account in the movement shown, then
+    ''' searches again so the report reads the fresh balances.
     ''' </summary>
     Private Sub BtnRefreshTreeMelsavel_Click(sender As Object, e As EventArgs) Handles BtnRefreshTreeMelsavel.Click
         Dim shown = TryCast(GridControl1.DataSource, DataTable)
-        If shown Is Nothing OrElse Not shown.Columns.Contains("TreeID") Then Exit Sub
-        Try
-            For Each account In shown.AsEnumerable().Select(Function(row) CLng(OBJ.ToDec(row("TreeID"), Nothing))).Distinct().ToList()
-                RefreshAccountOneFormula(account, OBJ.SQLconn.ConnectionString)
-            Next
-        Catch ex As Exception
-            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر تحديث رصيد الحسابات.", ex, "FrmQaidHaraka.BtnRefreshTreeMelsavel_Click", Me, ex.Message, MessageBoxIcon.Hand, "")
-            Exit Sub
-        End Try
-        BtnSearch.PerformClick()
+        If shown Is Nothing OrElse Not shown.Columns.Contains("TreeID") OrElse BackgroundWorker1.IsBusy Then Exit Sub
+        ' The accounts and the connection are read here, so the worker touches no control.
+        Dim accounts = shown.AsEnumerable().Select(Function(row) CLng(OBJ.ToDec(row("TreeID"), Nothing))).Distinct().ToList()
+        BtnRefreshTreeMelsavel.Enabled = False
+        BackgroundWorker1.RunWorkerAsync(Tuple.Create(accounts, OBJ.SQLconn.ConnectionString))
+    End Sub
+
+    Private Sub BackgroundWorker1_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
+        Dim job = DirectCast(e.Argument, Tuple(Of List(Of Long), String))
+        For Each account In job.Item1
+            RefreshAccountOneFormula(account, job.Item2)
+        Next
+    End Sub
+
+    Private Sub BackgroundWorker1_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
+        ' The form may have closed while the balances were refreshed.
+        If IsDisposed Then Return
+        BtnRefreshTreeMelsavel.Enabled = True
+        If e.Error IsNot Nothing Then
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر تحديث رصيد الحسابات.", e.Error, "FrmQaidHaraka.BtnRefreshTreeMelsavel_Click", Me, e.Error.Message, MessageBoxIcon.Hand, "")
+        ElseIf Not e.Cancelled Then
+            BtnSearch.PerformClick()
+        End If
     End Sub
 
     ''' <summary>

@@ -1,7 +1,7 @@
 Imports DevExpress.XtraEditors.Controls
 
-' The report's currency and book pickers and the grid's wheel, handled as the sibling movement
-' reports handle theirs.
+' The report's currency and book pickers and the grid's wheel and row colours, handled as the
+' sibling movement reports handle theirs.
 Partial Public Class FrmQaidHaraka
 
     Private Sub CurrName_KeyDown(sender As Object, e As KeyEventArgs) Handles CurrName.KeyDown
@@ -76,6 +76,18 @@ Partial Public Class FrmQaidHaraka
                 GridView1.FocusedRowHandle = currentRow + 1
             End If
             CType(e, HandledMouseEventArgs).Handled = True
+        End If
+    End Sub
+
+    Private Sub GridView1_RowStyle(sender As Object, e As DevExpress.XtraGrid.Views.Grid.RowStyleEventArgs) Handles GridView1.RowStyle
+        If GridView1.RowCount = 0 Or e.RowHandle < 0 Then Exit Sub
+        ' Pending entries take orange and reviewed (locked) entries green; the rest keep their own colour.
+        If SilaGridCellValue.Number(GridView1, e.RowHandle, colDocumentWait) = 1 Then
+            e.Appearance.BackColor2 = Color.FromArgb(150, Color.Orange)
+        ElseIf SilaGridCellValue.Number(GridView1, e.RowHandle, colQaidDon) = 1 Then
+            e.Appearance.BackColor2 = Color.FromArgb(150, Color.LightGreen)
+        Else
+            e.Appearance.BackColor2 = e.Appearance.BackColor
         End If
     End Sub
 

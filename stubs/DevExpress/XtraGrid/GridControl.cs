@@ -206,7 +206,8 @@ namespace DevExpress.XtraGrid
                 var c = shownColumns[i];
                 box.Tag = c;
                 box.Enabled = c.OptionsFilter.AllowAutoFilter && c.OptionsFilter.AllowFilter;
-                var r = grid.GetColumnDisplayRectangle(i, false);
+                // While the view adds its columns one by one the inner grid may not hold column i yet.
+                var r = i < grid.Columns.Count ? grid.GetColumnDisplayRectangle(i, false) : Rectangle.Empty;
                 box.Visible = r.Width > 0;
                 box.SetBounds(r.X, 0, r.Width, filterRow.Height);
             }
