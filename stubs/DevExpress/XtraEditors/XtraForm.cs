@@ -33,6 +33,8 @@ namespace DevExpress.XtraEditors
         public bool AllowFormSkin { get; set; } = true;
         public FormBorderEffect FormBorderEffect { get; set; }
         public string HtmlText { get; set; }
+        /// <summary>Mono's WinForms has no Control.DeviceDpi: the screen's DPI.</summary>
+        public new int DeviceDpi => ScreenDpi.Value;
 
         /// <summary>Brings the icon and appearance set on the form to the WinForms form before it shows.</summary>
         protected override void OnHandleCreated(EventArgs e)
@@ -50,6 +52,14 @@ namespace DevExpress.XtraEditors
         public UserLookAndFeel LookAndFeel { get; } = new UserLookAndFeel();
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public string HtmlText { get; set; }
+        public new int DeviceDpi => ScreenDpi.Value;
+    }
+
+    /// <summary>The screen's DPI, read once (Mono's WinForms has no Control.DeviceDpi).</summary>
+    public static class ScreenDpi
+    {
+        static readonly Lazy<int> dpi = new Lazy<int>(() => { using (var g = Graphics.FromHwnd(IntPtr.Zero)) return (int)Math.Round(g.DpiX); });
+        public static int Value => dpi.Value;
     }
 
     public static class WindowsFormsSettings

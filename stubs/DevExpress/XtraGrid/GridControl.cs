@@ -17,6 +17,7 @@ namespace DevExpress.XtraGrid
 {
     public class GridControl : DevExpress.XtraEditors.Container.EditorContainer
     {
+        public new int DeviceDpi => DevExpress.XtraEditors.ScreenDpi.Value;
         public const int InvalidRowHandle = int.MinValue;
         public const int NewItemRowHandle = int.MinValue + 1;
         public const int AutoFilterRowHandle = int.MinValue + 2;
