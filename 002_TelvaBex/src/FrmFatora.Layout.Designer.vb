@@ -1725,6 +1725,8 @@ Partial Class FrmFatora
         Me.OrderWorkflowLayout.Controls.Add(Me.BtnOrderWfClose)
         Me.OrderWorkflowLayout.Location = New System.Drawing.Point(10, 30)
         Me.OrderWorkflowLayout.Name = "OrderWorkflowLayout"
+        Me.OrderWorkflowLayout.RowCount = 1
+        Me.OrderWorkflowLayout.RowStyles.Add(New RowStyle(SizeType.Percent, 100.0!))
         Me.OrderWorkflowLayout.Size = New System.Drawing.Size(1240, 178)
         Me.OrderWorkflowStrip.Controls.Add(Me.OrderWorkflowLayout)
         Me.OrderWorkflowStrip.Location = New System.Drawing.Point(10, 1366)
