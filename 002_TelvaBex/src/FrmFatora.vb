@@ -727,7 +727,7 @@ Partial Public Class FrmFatora
     Private _orderWfVersion As Integer
     Private _orderWfRefreshQueued As Boolean
     Private _orderWfReadFailed As Boolean
-    Private _orderWfLastState As String
+    Private _orderWfLastState As String = String.Empty
     ''' <summary>
     ''' HashSet.Add returns False for an id already present, so adding a line twice keeps one entry.
     ''' </summary>
