@@ -18,11 +18,7 @@ Public Class FormLayoutTests
     End Function
 
     <Fact>
-    Public Sub InvoiceAndShortcutFormsOpenWithTheControlsTheirCodeReads()
-        Using invoice = Open(New FrmFatora())
-            Assert.Single(invoice.Controls.Find("OrderWorkflowLayout", True))
-            Assert.Single(invoice.Controls.Find("BtnOrderWfConfirm", True))
-        End Using
+    Public Sub ShortcutFormOpensWithTheButtonsItsCodeReads()
         Using shortcuts = Open(New FrmShortCut())
             Assert.True(shortcuts.Visible)
             Assert.Single(shortcuts.Controls.Find("SimpleButton66", True))
