@@ -269,7 +269,7 @@ Partial Public Class FrmFatora
     Private _entryOldLayoutPending As Boolean
     Private _entryAnyLayoutRestored As Boolean
     Private _entryDefaultsDone As Boolean
-    Private _entryDenied As List(Of GridColumn)
+    Private _entryDenied As New List(Of GridColumn)()
     Private _entryRescuing As Boolean
     Private _entryHeaderSignature As String
     ''' <summary>
@@ -675,10 +675,10 @@ Partial Public Class FrmFatora
     ''' With the default comparer, String keys are case-sensitive, so "ItemName" and "itemname" are
     ''' separate entries.
     ''' </summary>
-    Private FastGridOldAllowEdit As Dictionary(Of String, Boolean)
-    Private FastGridOldAllowFocus As Dictionary(Of String, Boolean)
-    Private FastGridOldReadOnlyCol As Dictionary(Of String, Boolean)
-    Private FastGridOldColumnEdit As Dictionary(Of String, DevExpress.XtraEditors.Repository.RepositoryItem)
+    Private FastGridOldAllowEdit As New Dictionary(Of String, Boolean)()
+    Private FastGridOldAllowFocus As New Dictionary(Of String, Boolean)()
+    Private FastGridOldReadOnlyCol As New Dictionary(Of String, Boolean)()
+    Private FastGridOldColumnEdit As New Dictionary(Of String, DevExpress.XtraEditors.Repository.RepositoryItem)()
     Private FastGridTextEditRepository As DevExpress.XtraEditors.Repository.RepositoryItemTextEdit
     Private _fastGridEditorDoubleClickTick As Integer
     Private Const GridMoveAutoRowHeightMaxRows As Integer = 200

@@ -130,13 +130,13 @@ Partial Public Class FrmMakhzonMelsavel
     ''' while the indexer overwrites it. Dictionary has no locking of its own, so reads and writes
     ''' from the BackgroundWorkers' DoWork need their own coordination with the UI thread.
     ''' </summary>
-    Private _itemThumbnailCache As Dictionary(Of Long, Image)
+    Private _itemThumbnailCache As New Dictionary(Of Long, Image)()
     ''' <summary>
     ''' HashSet.Add returns False for an ID that is already present instead of throwing, and that
     ''' return value can serve as the already-pending check. Like the dictionary above, it has no
     ''' locking of its own.
     ''' </summary>
-    Private _itemThumbnailPending As HashSet(Of Long)
+    Private _itemThumbnailPending As New HashSet(Of Long)()
     ''' <summary>
     ''' Like _searchVersion, incrementing this past Integer.MaxValue with + throws OverflowException
     ''' under VB's default overflow checking.
