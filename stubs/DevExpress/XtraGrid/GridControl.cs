@@ -206,7 +206,8 @@ namespace DevExpress.XtraGrid
                 var c = shownColumns[i];
                 box.Tag = c;
                 box.Enabled = c.OptionsFilter.AllowAutoFilter && c.OptionsFilter.AllowFilter;
-                var r = grid.GetColumnDisplayRectangle(i, false);
+                // While SyncView adds columns, the shown list may run ahead of the grid's columns.
+                var r = i < grid.ColumnCount ? grid.GetColumnDisplayRectangle(i, false) : System.Drawing.Rectangle.Empty;
                 box.Visible = r.Width > 0;
                 box.SetBounds(r.X, 0, r.Width, filterRow.Height);
             }

@@ -1,0 +1,32 @@
+Imports System.Windows.Forms
+Imports TelvaBex
+
+Public Class ScreenTests
+    <Fact>
+    Public Sub ConnectServerSavesTheTypedServerAndAnswersOk()
+        Dim settings = CType(GetType(FrmConnectServer).Assembly.GetType("TelvaBex.My.MySettings", True).GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
+        Dim before = settings("server_name")
+        Using form As New FrmConnectServer()
+            form.Show()
+            Application.DoEvents()
+            form.Controls.Find("ServerName", True).Single().Text = "  .\SQLEXPRESS "
+            Try
+                CType(form.Controls.Find("BtnSave", True).Single(), DevExpress.XtraEditors.SimpleButton).PerformClick()
+                Assert.Equal(DialogResult.OK, form.DialogResult)
+                Assert.Equal(".\SQLEXPRESS", settings("server_name"))
+            Finally
+                settings("server_name") = before
+                settings.Save()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SplashClosesByItselfSoTheLoginGoesOn()
+        Using splash As New frmSplashScreen()
+            Dim shown = Diagnostics.Stopwatch.StartNew()
+            splash.ShowDialog()
+            Assert.InRange(shown.ElapsedMilliseconds, 1000L, 10000L)
+        End Using
+    End Sub
+End Class
