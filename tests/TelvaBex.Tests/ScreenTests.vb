@@ -29,4 +29,15 @@ Public Class ScreenTests
             Assert.InRange(shown.ElapsedMilliseconds, 1000L, 10000L)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ReceiptsWorkspaceAsksItsHostForANewFinancialVoucher()
+        Using form As New FrmWorkspaceReceipts()
+            Dim askedType As Integer
+            AddHandler form.EsalRequested, Sub(owner, formType, title, esalId, sheet) askedType = formType
+            Dim ribbon = CType(form.Controls.Find("ribbonReceiptCommands", True).Single(), DevExpress.XtraBars.Ribbon.RibbonControl)
+            ribbon.Items.OfType(Of DevExpress.XtraBars.BarButtonItem)().Single(Function(item) item.Name = "barFinancialVoucher").PerformClick()
+            Assert.Equal(25, askedType)
+        End Using
+    End Sub
 End Class
