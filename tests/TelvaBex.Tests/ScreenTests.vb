@@ -40,4 +40,20 @@ Public Class ScreenTests
             Assert.Equal(25, askedType)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub PartySearchWithoutCrmAccessTellsTheUserAndHandsBackNoParty()
+        Using picker As New FrmCrmPartySearch(), closer As New Timer With {.Interval = 200, .Enabled = True}
+            Dim told As String = Nothing
+            AddHandler closer.Tick, Sub()
+                                        Dim box = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f IsNot picker AndAlso f.Modal)
+                                        If box Is Nothing Then Return
+                                        told = box.Text
+                                        box.Close()
+                                    End Sub
+            Assert.NotEqual(DialogResult.OK, picker.ShowDialog())
+            Assert.Equal("رسـالة", told)
+            Assert.Equal(0L, picker.SelectedId)
+        End Using
+    End Sub
 End Class
