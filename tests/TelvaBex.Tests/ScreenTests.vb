@@ -1,0 +1,59 @@
+Imports System.Windows.Forms
+Imports TelvaBex
+
+Public Class ScreenTests
+    <Fact>
+    Public Sub ConnectServerSavesTheTypedServerAndAnswersOk()
+        Dim settings = CType(GetType(FrmConnectServer).Assembly.GetType("TelvaBex.My.MySettings", True).GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
+        Dim before = settings("server_name")
+        Using form As New FrmConnectServer()
+            form.Show()
+            Application.DoEvents()
+            form.Controls.Find("ServerName", True).Single().Text = "  .\SQLEXPRESS "
+            Try
+                CType(form.Controls.Find("BtnSave", True).Single(), DevExpress.XtraEditors.SimpleButton).PerformClick()
+                Assert.Equal(DialogResult.OK, form.DialogResult)
+                Assert.Equal(".\SQLEXPRESS", settings("server_name"))
+            Finally
+                settings("server_name") = before
+                settings.Save()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SplashClosesByItselfSoTheLoginGoesOn()
+        Using splash As New frmSplashScreen()
+            Dim shown = Diagnostics.Stopwatch.StartNew()
+            splash.ShowDialog()
+            Assert.InRange(shown.ElapsedMilliseconds, 1000L, 10000L)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ReceiptsWorkspaceAsksItsHostForANewFinancialVoucher()
+        Using form As New FrmWorkspaceReceipts()
+            Dim askedType As Integer
+            AddHandler form.EsalRequested, Sub(owner, formType, title, esalId, sheet) askedType = formType
+            Dim ribbon = CType(form.Controls.Find("ribbonReceiptCommands", True).Single(), DevExpress.XtraBars.Ribbon.RibbonControl)
+            ribbon.Items.OfType(Of DevExpress.XtraBars.BarButtonItem)().Single(Function(item) item.Name = "barFinancialVoucher").PerformClick()
+            Assert.Equal(25, askedType)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PartySearchWithoutCrmAccessTellsTheUserAndHandsBackNoParty()
+        Using picker As New FrmCrmPartySearch(), closer As New Timer With {.Interval = 200, .Enabled = True}
+            Dim told As String = Nothing
+            AddHandler closer.Tick, Sub()
+                                        Dim box = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f IsNot picker AndAlso f.Modal)
+                                        If box Is Nothing Then Return
+                                        told = box.Text
+                                        box.Close()
+                                    End Sub
+            Assert.NotEqual(DialogResult.OK, picker.ShowDialog())
+            Assert.Equal("رسـالة", told)
+            Assert.Equal(0L, picker.SelectedId)
+        End Using
+    End Sub
+End Class
