@@ -208,29 +208,31 @@ Partial Public Class FrmTreeHaraka
                                                         ' The report form and the print link are built
                                                         ' inside Invoke so that they are created on the
                                                         ' form's UI thread.
-                                                        Invoke(Sub()
-                                                                   Dim FrmRe As New FrmReport
-                                                                   Dim link As DevExpress.XtraPrinting.PrintableComponentLink = BuildPrintLink(BuildPrintFrame(Nothing))
-                                                                   FrmRe.docViewer.DocumentSource = link
-                                                                   FrmRe.docViewer.Refresh()
-                                                                   ' CreateDocument runs after DocumentSource is set,
-                                                                   ' so the viewer shows the finished document.
-                                                                   link.CreateDocument()
-                                                                   FrmRe.docViewer.Refresh()
-                                                                   FrmRe.DocumentTitel = Me.Text
-                                                                   FrmRe.DocumentNo = ""
-                                                                   FrmRe.HesabNum = Me.TreeID.Text
-
-                                                                   FrmRe.reciver_number = Me.MobileNo.Text
-                                                                   ' The wait form may not be open, so a failure to
-                                                                   ' close it is ignored.
-                                                                   Try
-                                                                       SplashScreenManager.CloseDefaultWaitForm()
-                                                                   Catch
-                                                                   End Try
-                                                                   FrmRe.ShowDialog()
-                                                               End Sub)
+                                                        Invoke(Sub() ShowStatementPreview())
                                                     End Sub)
+    End Sub
+
+    Private Sub ShowStatementPreview()
+        Dim FrmRe As New FrmReport
+        Dim link As DevExpress.XtraPrinting.PrintableComponentLink = BuildPrintLink(BuildPrintFrame(Nothing))
+        FrmRe.docViewer.DocumentSource = link
+        FrmRe.docViewer.Refresh()
+        ' CreateDocument runs after DocumentSource is set,
+        ' so the viewer shows the finished document.
+        link.CreateDocument()
+        FrmRe.docViewer.Refresh()
+        FrmRe.DocumentTitel = Me.Text
+        FrmRe.DocumentNo = ""
+        FrmRe.HesabNum = Me.TreeID.Text
+
+        FrmRe.reciver_number = Me.MobileNo.Text
+        ' The wait form may not be open, so a failure to
+        ' close it is ignored.
+        Try
+            SplashScreenManager.CloseDefaultWaitForm()
+        Catch
+        End Try
+        FrmRe.ShowDialog()
     End Sub
 
 
