@@ -14,7 +14,7 @@ namespace DevExpress.XtraWaitForm
         private readonly Label caption = new Label { Dock = DockStyle.Top, Height = 22, Font = new Font(SystemFonts.DefaultFont, FontStyle.Bold) };
         private readonly Label description = new Label { Dock = DockStyle.Top, Height = 20 };
         private readonly ProgressBar bar = new ProgressBar { Dock = DockStyle.Top, Height = 14, Style = ProgressBarStyle.Marquee };
-        public ProgressPanel() { Controls.Add(bar); Controls.Add(description); Controls.Add(caption); Size = new Size(246, 66); }
+        public ProgressPanel() { SetStyle(ControlStyles.SupportsTransparentBackColor, true); Controls.Add(bar); Controls.Add(description); Controls.Add(caption); Size = new Size(246, 66); }
         public string Caption { get => caption.Text; set => caption.Text = value; }
         public string Description { get => description.Text; set => description.Text = value; }
         public override string Text { get => Caption; set => Caption = value; }

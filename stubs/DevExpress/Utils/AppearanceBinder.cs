@@ -26,7 +26,13 @@ namespace DevExpress.Utils
             var a = appearance;
             if (!a.ForeColor.IsEmpty) { control.ForeColor = a.ForeColor; lastFore = a.ForeColor; }
             else if (!lastFore.IsEmpty) { if (control.ForeColor == lastFore) control.ForeColor = Color.Empty; lastFore = Color.Empty; }
-            if (!a.BackColor.IsEmpty) { control.BackColor = a.BackColor; lastBack = a.BackColor; }
+            if (!a.BackColor.IsEmpty)
+            {
+                // A control that can't take a see-through colour shows its parent's colour instead.
+                try { control.BackColor = a.BackColor; }
+                catch (ArgumentException) { control.BackColor = control.Parent?.BackColor ?? Color.Empty; }
+                lastBack = a.BackColor;
+            }
             else if (!lastBack.IsEmpty) { if (control.BackColor == lastBack) control.BackColor = Color.Empty; lastBack = Color.Empty; }
             if (a.HasFont) { var f = a.Font; if (!f.Equals(control.Font)) control.Font = f; lastFont = f; }
             else if (lastFont != null) { if (control.Font == lastFont) control.Font = null; lastFont = null; }
