@@ -6,9 +6,19 @@ Public Class StartTests
     ' its own message instead of failing.
     <Fact>
     Public Sub CompanyScreenShowsItsMessageWhenTheRegistryCannotBeReached()
-        Using form As New FrmChoseCombany()
+        Dim boxes As New List(Of String)
+        Using form As New FrmChoseCombany(), closer As New Timer With {.Interval = 200}
+            ' A box that opens meanwhile (the load's own message, or an error window) is noted and closed.
+            AddHandler closer.Tick, Sub()
+                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                                            boxes.Add(box.GetType().Name)
+                                            box.Close()
+                                        Next
+                                    End Sub
+            closer.Start()
             form.Show()
             Application.DoEvents()
+            Assert.DoesNotContain(NameOf(FrmVelratoErrorDetails), boxes)
             form.show_company(True)
             Dim status = form.Controls.Find("ResidentStartupStatus", True).Single()
             Assert.Equal("تعذر تحميل قائمة الشركات. تحقق من إعدادات الاتصال بقاعدة النظام، أو افتح الدعم الفني.", status.Text)
