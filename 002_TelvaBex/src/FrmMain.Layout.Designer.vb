@@ -446,11 +446,13 @@ Partial Class FrmMain
         '
         'BarAccountTransactions
         '
+        Me.BarAccountTransactions.Caption = "معاملات الحساب"
         Me.BarAccountTransactions.Id = 17
         Me.BarAccountTransactions.Name = "BarAccountTransactions"
         '
         'BarFinancialTxn
         '
+        Me.BarFinancialTxn.Caption = "سند مالي"
         Me.BarFinancialTxn.Id = 18
         Me.BarFinancialTxn.Name = "BarFinancialTxn"
         '
@@ -597,11 +599,13 @@ Partial Class FrmMain
         '
         'BarHelp
         '
+        Me.BarHelp.Caption = "المساعدة"
         Me.BarHelp.Id = 43
         Me.BarHelp.Name = "BarHelp"
         '
         'BarGuide
         '
+        Me.BarGuide.Caption = "دليل المستخدم"
         Me.BarGuide.Id = 44
         Me.BarGuide.Name = "BarGuide"
         '
@@ -690,6 +694,7 @@ Partial Class FrmMain
         '
         'BarWebSyncCenter
         '
+        Me.BarWebSyncCenter.Caption = "مركز المزامنة"
         Me.BarWebSyncCenter.Id = 60
         Me.BarWebSyncCenter.Name = "BarWebSyncCenter"
         '
@@ -724,6 +729,7 @@ Partial Class FrmMain
         '
         'BarUpdate
         '
+        Me.BarUpdate.Caption = "التحديثات"
         Me.BarUpdate.Id = 66
         Me.BarUpdate.Name = "BarUpdate"
         '
@@ -857,6 +863,7 @@ Partial Class FrmMain
         '
         'BarLogout
         '
+        Me.BarLogout.Caption = "تسجيل الخروج"
         Me.BarLogout.Id = 90
         Me.BarLogout.Name = "BarLogout"
         '
@@ -878,6 +885,7 @@ Partial Class FrmMain
         '
         'BarActiveInfo
         '
+        Me.BarActiveInfo.Caption = "الترخيص"
         Me.BarActiveInfo.Id = 94
         Me.BarActiveInfo.Name = "BarActiveInfo"
         '
