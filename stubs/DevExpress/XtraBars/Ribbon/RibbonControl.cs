@@ -1,5 +1,6 @@
 // Stands in for DevExpress.XtraBars.Ribbon.RibbonControl: pages, groups and item links kept as set, shown as a real
-// TabControl (a tab per visible page, a captioned box per visible group, a ToolStrip of the group's items).
+// TabControl (a tab per visible page, a captioned box per visible group, a ToolStrip of the group's items), with the
+// caption bar's and quick access toolbar's links on a ToolStrip above the tabs.
 // Clicking an item raises its ItemClick; choosing a tab sets SelectedPage.
 using System;
 using System.Collections.Generic;
@@ -47,6 +48,7 @@ namespace DevExpress.XtraBars.Ribbon
     public class RibbonControl : Control, ISupportInitialize
     {
         private readonly TabControl tabs = new TabControl { Dock = DockStyle.Fill };
+        private readonly ToolStrip captionStrip = new ToolStrip { Dock = DockStyle.Top, GripStyle = ToolStripGripStyle.Hidden, Visible = false };
         private RibbonPage selectedPage;
         private bool rebuildPending, building;
 
@@ -57,6 +59,9 @@ namespace DevExpress.XtraBars.Ribbon
             Dock = DockStyle.Top;
             Height = 130;
             Controls.Add(tabs);
+            Controls.Add(captionStrip);
+            CaptionBarItemLinks.Changed += (s, e) => ScheduleRebuild();
+            Toolbar.ItemLinks.Changed += (s, e) => ScheduleRebuild();
             tabs.SelectedIndexChanged += (s, e) =>
             {
                 if (building) return;
@@ -156,6 +161,11 @@ namespace DevExpress.XtraBars.Ribbon
                     tabs.TabPages.Add(tab);
                     if (page == selectedPage) tabs.SelectedTab = tab;
                 }
+                foreach (var old in captionStrip.Items.Cast<ToolStripItem>().ToList()) old.Dispose();
+                captionStrip.Items.Clear();
+                foreach (var link in Toolbar.ItemLinks.Concat(CaptionBarItemLinks))
+                    if (link.Item != null) captionStrip.Items.Add(link.Item.CreateStripItem(link));
+                captionStrip.Visible = captionStrip.Items.Count > 0;
             }
             finally
             {
@@ -167,7 +177,7 @@ namespace DevExpress.XtraBars.Ribbon
         private Control CreateGroupBox(RibbonPageGroup group)
         {
             var box = new GroupBox { Text = group.Text, Name = group.Name, AutoSize = true, AutoSizeMode = AutoSizeMode.GrowAndShrink, Tag = group };
-            var strip = new ToolStrip { Dock = DockStyle.Fill, GripStyle = ToolStripGripStyle.Hidden, AutoSize = true, Tag = group };
+            var strip = new ToolStrip { Dock = DockStyle.None, Location = new Point(3, 16), GripStyle = ToolStripGripStyle.Hidden, CanOverflow = false, AutoSize = true, Tag = group };
             foreach (var link in group.ItemLinks)
             {
                 if (link.Item == null) continue;
