@@ -37,6 +37,7 @@ Public Class MainWindowTests
             Dim shown = Inside(tabs).OfType(Of ToolStrip)().SelectMany(Function(s) s.Items.Cast(Of ToolStripItem)()).
                 Single(Function(i) i.Name = "BarLogout")
             Assert.Equal("تسجيل الخروج", shown.Text)
+            Assert.Equal(ToolStripItemPlacement.Main, shown.Placement)
             Assert.Equal({"تسجيل الخروج"}, Noting(main, AddressOf shown.PerformClick))
         End Using
     End Sub
