@@ -174,7 +174,7 @@ Partial Public Class UcSilaWorkspaceHome
     Private _myDayListCapped As Boolean
     Private _myDayCountBaseWidth As Integer
     Private ReadOnly _myDayAllowedKeys As New HashSet(Of String)()
-    Private _myDayDocumentRows As List(Of SilaWorkspaceMyDaySummaryRow)
+    Private _myDayDocumentRows As New List(Of SilaWorkspaceMyDaySummaryRow)
     Private _myDayAlertCount As Integer
     ''' <summary>
     ''' Until it is assigned, this holds DateTime.MinValue. Any age computed from it before the

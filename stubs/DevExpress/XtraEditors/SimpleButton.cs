@@ -19,7 +19,7 @@ namespace DevExpress.XtraEditors
         public int ImageToTextIndent { get; set; } = -1;
     }
 
-    public class SimpleButton : Button
+    public class SimpleButton : Button, IButtonControl
     {
         private string toolTip = "";
         public SimpleButton() { UseVisualStyleBackColor = true; new AppearanceBinder(this, Appearance, () => { if (ImageOptions.Image != null && Image == null) Image = ImageOptions.Image; }); }
@@ -44,6 +44,8 @@ namespace DevExpress.XtraEditors
         public ImageAlignToText ImageToTextAlignment { get => ImageOptions.ImageToTextAlignment; set => ImageOptions.ImageToTextAlignment = value; }
         public ImageLocation ImageLocation { get => ImageOptions.Location; set => ImageOptions.Location = value; }
         public virtual Size CalcBestSize() => GetPreferredSize(Size.Empty);
+        /// <summary>Raises Click on a shown, enabled button, also one that takes no focus (AllowFocus false).</summary>
+        public new void PerformClick() { if (AllowFocus) base.PerformClick(); else if (Visible && Enabled) OnClick(EventArgs.Empty); }
 
     }
 
