@@ -56,4 +56,24 @@ Public Class ScreenTests
             Assert.Equal(0L, picker.SelectedId)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ReportPreviewShowsAReportItsCallerHandsOverUnbuilt()
+        Dim sections As New DataTable()
+        sections.Columns.Add("SectionTitle", GetType(String))
+        sections.Columns.Add("SectionBody", GetType(String))
+        sections.Rows.Add("Histology", "Adenocarcinoma")
+        Using report As New RptCancerRegistry(), preview As New FrmReport(), closer As New Timer With {.Interval = 200, .Enabled = True}
+            report.ConfigureReport(sections, "Patient 7", "Registry form")
+            Dim viewer = preview.Controls.OfType(Of DevExpress.XtraPrinting.Preview.DocumentViewer)().Single()
+            viewer.DocumentSource = report
+            Dim shown As String = Nothing
+            AddHandler closer.Tick, Sub()
+                                        shown = viewer.Controls.OfType(Of TextBox)().Single().Text
+                                        preview.Close()
+                                    End Sub
+            preview.ShowDialog()
+            Assert.Contains("Adenocarcinoma", shown)
+        End Using
+    End Sub
 End Class

@@ -34,7 +34,14 @@ namespace DevExpress.XtraPrinting.Preview
 
         private void ShowDocument() { var ps = PrintingSystem; box.Text = ps == null ? "" : PlainExport.Text(ps); }
 
-        public override void Refresh() { ShowDocument(); base.Refresh(); }
+        // As the viewer's default RequestDocumentCreation: a report or link with no document yet is built when the viewer is refreshed or shown.
+        public override void Refresh() { CreateMissingDocument(); ShowDocument(); base.Refresh(); }
+        protected override void OnVisibleChanged(EventArgs e) { if (Visible) { CreateMissingDocument(); ShowDocument(); } base.OnVisibleChanged(e); }
+        private void CreateMissingDocument()
+        {
+            if (PrintingSystem == null || PrintingSystem.Pages.Count > 0) return;
+            if (source is DevExpress.XtraReports.UI.XtraReport r) r.CreateDocument(); else (source as LinkBase)?.CreateDocument();
+        }
 
         /// <summary>Runs a preview command; a command the printing system hides (visibility None) does nothing.</summary>
         public void ExecCommand(PrintingSystemCommand command)
