@@ -11,23 +11,6 @@ Public Class EventJoinScreenTests
         Return CType(parent.Controls.Find(name, True).Single(), T)
     End Function
 
-    ''' <summary>Runs act, closing and noting the caption of every other window opened meanwhile.</summary>
-    Private Shared Function Noting(keep As Form, act As Action) As List(Of String)
-        Dim opened As New List(Of String)
-        Using closer As New Timer With {.Interval = 100}
-            AddHandler closer.Tick, Sub()
-                                        For Each other In Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot keep).ToList()
-                                            opened.Add(other.Text)
-                                            other.Close()
-                                        Next
-                                    End Sub
-            closer.Start()
-            act()
-            Application.DoEvents()
-        End Using
-        Return opened
-    End Function
-
     <Fact>
     Public Sub StatementNotesShowTheNotApplicableReasonAfterTheText()
         Dim notes As New DataTable()

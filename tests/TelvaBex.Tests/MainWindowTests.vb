@@ -6,23 +6,6 @@ Imports TelvaBex
 ' database and ends the process without it, so the window gets its handle without being shown.
 Public Class MainWindowTests
 
-    ''' <summary>Runs act, closing and noting the caption of every other window opened meanwhile.</summary>
-    Private Shared Function Noting(keep As Form, act As Action) As List(Of String)
-        Dim opened As New List(Of String)
-        Using closer As New Timer With {.Interval = 100}
-            AddHandler closer.Tick, Sub()
-                                        For Each other In Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot keep).ToList()
-                                            opened.Add(other.Text)
-                                            other.Close()
-                                        Next
-                                    End Sub
-            closer.Start()
-            act()
-            Application.DoEvents()
-        End Using
-        Return opened
-    End Function
-
     Private Shared Function Inside(root As Control) As IEnumerable(Of Control)
         Return root.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(Inside(c)))
     End Function

@@ -4,23 +4,6 @@ Imports TelvaBex
 ' The login opens without a database server here: its load warns of the closed connection.
 Public Class StartJoinTests
 
-    ''' <summary>Runs act, closing and noting the caption of every other window opened meanwhile.</summary>
-    Private Shared Function Noting(keep As Form, act As Action) As List(Of String)
-        Dim opened As New List(Of String)
-        Using closer As New Timer With {.Interval = 100}
-            AddHandler closer.Tick, Sub()
-                                        For Each other In Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot keep).ToList()
-                                            opened.Add(other.Text)
-                                            other.Close()
-                                        Next
-                                    End Sub
-            closer.Start()
-            act()
-            Application.DoEvents()
-        End Using
-        Return opened
-    End Function
-
     Private Shared Function ShownLogin() As FrmLogin
         Dim login As New FrmLogin()
         Noting(login, AddressOf login.Show)
