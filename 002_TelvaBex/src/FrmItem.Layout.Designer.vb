@@ -441,7 +441,7 @@ Partial Class FrmItem
         Me.GridControl7 = New DevExpress.XtraGrid.GridControl()
         Me.XtraTabPageGift = New DevExpress.XtraTab.XtraTabPage()
         Me.LabelMarbleWastePercent = New DevExpress.XtraEditors.LabelControl()
-        Me.MarbleWastePercent = New DevExpress.XtraEditors.TextEdit()
+        Me.MarbleWastePercent = New DevExpress.XtraEditors.SpinEdit()
         Me.SpinTaqreep = New DevExpress.XtraEditors.SpinEdit()
         Me.ItemKham1 = New DevExpress.XtraEditors.ComboBoxEdit()
         Me.ItemKham1Wazn = New DevExpress.XtraEditors.ComboBoxEdit()

@@ -42,6 +42,12 @@ namespace DevExpress.XtraEditors
             else if (IconOptions.Image is Bitmap bmp) { try { Icon = Icon.FromHandle(bmp.GetHicon()); } catch (Exception) { } }
             ShowIcon = IconOptions.ShowIcon;
         }
+
+        /// <summary>A form closed during its Load raises no Shown, as on Windows (Mono raises it anyway).</summary>
+        protected override void OnShown(EventArgs e)
+        {
+            if (!IsDisposed && !Disposing && IsHandleCreated) base.OnShown(e);
+        }
     }
 
     public class XtraUserControl : UserControl
