@@ -6,10 +6,15 @@ Imports System.Runtime.CompilerServices
 ''' </summary>
 Friend Module SilaControlDpi
 
+    ' Set once the runtime has shown it has no DeviceDpi, so paint paths don't throw on every call.
+    Private _deviceDpiMissing As Boolean
+
     Friend Function DeviceDpiOf(control As Control) As Integer
+        If _deviceDpiMissing Then Return 96
         Try
             Return ReadDeviceDpi(control)
         Catch ex As MissingMethodException
+            _deviceDpiMissing = True
             Return 96
         End Try
     End Function
