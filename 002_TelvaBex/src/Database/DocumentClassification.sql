@@ -1,0 +1,45 @@
+-- Document secrecy levels (0 ordinary, 1 restricted, 2 confidential, 3 top secret): the switch,
+-- the level column of each document family, and the signed-in sessions with their clearance.
+IF COL_LENGTH(N'dbo.TblProgSetting',N'DocumentClassificationEnabled') IS NULL ALTER TABLE dbo.TblProgSetting ADD DocumentClassificationEnabled bit NULL;
+GO
+IF OBJECT_ID(N'dbo.TblFatora',N'U') IS NOT NULL AND COL_LENGTH(N'dbo.TblFatora',N'DocumentClassification') IS NULL ALTER TABLE dbo.TblFatora ADD DocumentClassification tinyint NULL;
+GO
+IF OBJECT_ID(N'dbo.TblEsal',N'U') IS NOT NULL AND COL_LENGTH(N'dbo.TblEsal',N'DocumentClassification') IS NULL ALTER TABLE dbo.TblEsal ADD DocumentClassification tinyint NULL;
+GO
+IF OBJECT_ID(N'dbo.TblFinancialTxn',N'U') IS NOT NULL AND COL_LENGTH(N'dbo.TblFinancialTxn',N'DocumentClassification') IS NULL ALTER TABLE dbo.TblFinancialTxn ADD DocumentClassification tinyint NULL;
+GO
+IF OBJECT_ID(N'dbo.TblItemJardMemo',N'U') IS NOT NULL AND COL_LENGTH(N'dbo.TblItemJardMemo',N'DocumentClassification') IS NULL ALTER TABLE dbo.TblItemJardMemo ADD DocumentClassification tinyint NULL;
+GO
+IF OBJECT_ID(N'dbo.TblQaidNo',N'U') IS NOT NULL AND COL_LENGTH(N'dbo.TblQaidNo',N'DocumentClassification') IS NULL ALTER TABLE dbo.TblQaidNo ADD DocumentClassification tinyint NULL;
+GO
+IF OBJECT_ID(N'dbo.TblDocumentClassificationSession',N'U') IS NULL
+CREATE TABLE dbo.TblDocumentClassificationSession(
+    SessionID uniqueidentifier NOT NULL CONSTRAINT PK_TblDocumentClassificationSession PRIMARY KEY,
+    UserNo bigint NOT NULL,
+    MaxLevel tinyint NOT NULL,
+    PermissionGeneration nvarchar(256) NOT NULL,
+    ExpiresUtc datetime2(0) NOT NULL,
+    Del bit NOT NULL CONSTRAINT DF_TblDocumentClassificationSession_Del DEFAULT 0,
+    SaveUser bigint NULL,
+    SaveDate datetime NULL,
+    SaveTime nvarchar(8) NULL);
+GO
+-- The clearance of the connection's session; a connection bound to no session is unrestricted.
+CREATE OR ALTER FUNCTION dbo.fnSilaClassifiedMaxLevel()
+RETURNS tinyint
+AS
+BEGIN
+    DECLARE @level tinyint;
+    SELECT @level=s.MaxLevel FROM dbo.TblDocumentClassificationSession s
+    WHERE s.SessionID=COALESCE(TRY_CONVERT(uniqueidentifier,SESSION_CONTEXT(N'sila_privacy_session')),
+                               TRY_CONVERT(uniqueidentifier,SESSION_CONTEXT(N'sila_web_session')),
+                               TRY_CONVERT(uniqueidentifier,RIGHT(APP_NAME(),36)))
+      AND s.Del=0 AND s.ExpiresUtc>SYSUTCDATETIME();
+    RETURN ISNULL(@level,3);
+END
+GO
+CREATE OR ALTER FUNCTION dbo.fnSilaDocumentClassificationAllowed(@Level tinyint)
+RETURNS TABLE
+AS RETURN
+SELECT CONVERT(bit,1) Allowed WHERE ISNULL(@Level,0)<=dbo.fnSilaClassifiedMaxLevel();
+GO

@@ -1,0 +1,13 @@
+-- Who may see confidential and top-secret documents, and the generation that any change of
+-- levels or rights raises so that captured web and AI results can tell they are stale.
+IF COL_LENGTH(N'dbo.TblSecurity',N'BarConfidentialDocuments') IS NULL ALTER TABLE dbo.TblSecurity ADD BarConfidentialDocuments int NULL;
+GO
+IF COL_LENGTH(N'dbo.TblSecurity',N'BarTopSecretDocuments') IS NULL ALTER TABLE dbo.TblSecurity ADD BarTopSecretDocuments int NULL;
+GO
+IF OBJECT_ID(N'dbo.TblDocumentClassificationSnapshotState',N'U') IS NULL
+CREATE TABLE dbo.TblDocumentClassificationSnapshotState(
+    Id int NOT NULL CONSTRAINT PK_TblDocumentClassificationSnapshotState PRIMARY KEY,
+    Generation bigint NOT NULL CONSTRAINT DF_TblDocumentClassificationSnapshotState_Generation DEFAULT 1);
+GO
+IF NOT EXISTS(SELECT 1 FROM dbo.TblDocumentClassificationSnapshotState WHERE Id=1) INSERT dbo.TblDocumentClassificationSnapshotState(Id) VALUES(1);
+GO

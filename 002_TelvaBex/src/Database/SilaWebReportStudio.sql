@@ -1,0 +1,129 @@
+-- The report studio: saved reports and their revisions, the queue of studio requests from the
+-- web that the desktop's studio worker claims, and the library procedure both sides call.
+IF OBJECT_ID(N'sila_web.StudioReport',N'U') IS NULL
+CREATE TABLE sila_web.StudioReport(
+    ReportID bigint IDENTITY(1,1) NOT NULL CONSTRAINT PK_StudioReport PRIMARY KEY,
+    CurrentRevision int NOT NULL CONSTRAINT DF_StudioReport_CurrentRevision DEFAULT(0));
+GO
+IF COL_LENGTH(N'sila_web.StudioReport',N'OwnerUserNo') IS NULL ALTER TABLE sila_web.StudioReport ADD OwnerUserNo bigint NULL;
+GO
+IF OBJECT_ID(N'sila_web.StudioRevision',N'U') IS NULL
+CREATE TABLE sila_web.StudioRevision(
+    ReportID bigint NOT NULL CONSTRAINT FK_StudioRevision_Report REFERENCES sila_web.StudioReport(ReportID),
+    Revision int NOT NULL,
+    DefinitionJson nvarchar(max) NOT NULL,
+    CONSTRAINT PK_StudioRevision PRIMARY KEY(ReportID,Revision));
+GO
+IF OBJECT_ID(N'sila_web.StudioRequest',N'U') IS NULL
+CREATE TABLE sila_web.StudioRequest(
+    RequestID uniqueidentifier NOT NULL CONSTRAINT PK_SilaWebStudioRequest PRIMARY KEY,
+    UserNo bigint NOT NULL,
+    SessionID uniqueidentifier NOT NULL,
+    Action varchar(32) NOT NULL,
+    Payload nvarchar(max) NOT NULL,
+    State varchar(20) NOT NULL CONSTRAINT DF_SilaWebStudioRequest_State DEFAULT 'pending',
+    LeaseToken uniqueidentifier NULL,
+    WorkerID uniqueidentifier NULL,
+    LeaseUntilUtc datetime2(3) NULL,
+    ResultJson nvarchar(max) NULL,
+    AuthorityJson nvarchar(max) NULL,
+    ErrorCode varchar(60) NULL,
+    ErrorMessage nvarchar(1000) NULL,
+    ReceivedUtc datetime2(3) NOT NULL CONSTRAINT DF_SilaWebStudioRequest_Received DEFAULT SYSUTCDATETIME(),
+    DoneUtc datetime2(3) NULL);
+GO
+CREATE OR ALTER PROCEDURE sila_web.report_studio_claim
+    @WorkerID uniqueidentifier,@LeaseSeconds int
+AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @id uniqueidentifier,@lease uniqueidentifier=NEWID();
+    SELECT TOP(1) @id=RequestID FROM sila_web.StudioRequest WITH(UPDLOCK,READPAST,ROWLOCK)
+    WHERE State='pending' OR (State='processing' AND LeaseUntilUtc<SYSUTCDATETIME())
+    ORDER BY ReceivedUtc;
+    IF @id IS NULL RETURN;
+    UPDATE sila_web.StudioRequest SET State='processing',LeaseToken=@lease,WorkerID=@WorkerID,
+        LeaseUntilUtc=DATEADD(second,@LeaseSeconds,SYSUTCDATETIME())
+    WHERE RequestID=@id;
+    SELECT RequestID,LeaseToken,UserNo,SessionID,Action,Payload FROM sila_web.StudioRequest WHERE RequestID=@id;
+END
+GO
+CREATE OR ALTER PROCEDURE sila_web.report_studio_complete
+    @RequestID uniqueidentifier,@LeaseToken uniqueidentifier,@ResultJson nvarchar(max),@AuthorityJson nvarchar(max)=NULL
+AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE sila_web.StudioRequest SET State='done',ResultJson=@ResultJson,AuthorityJson=@AuthorityJson,ErrorCode=NULL,
+        LeaseToken=NULL,LeaseUntilUtc=NULL,DoneUtc=SYSUTCDATETIME()
+    WHERE RequestID=@RequestID AND LeaseToken=@LeaseToken AND State='processing';
+    IF @@ROWCOUNT<>1 THROW 51451,'REPORT_STUDIO_LEASE_LOST',1;
+END
+GO
+CREATE OR ALTER PROCEDURE sila_web.report_studio_fail
+    @RequestID uniqueidentifier,@LeaseToken uniqueidentifier,@Code varchar(60),@Message nvarchar(1000)=NULL
+AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE sila_web.StudioRequest SET State='failed',ErrorCode=@Code,ErrorMessage=@Message,
+        LeaseToken=NULL,LeaseUntilUtc=NULL,DoneUtc=SYSUTCDATETIME()
+    WHERE RequestID=@RequestID AND LeaseToken=@LeaseToken AND State='processing';
+END
+GO
+-- The saved-report library. Answers one JSON object: a report's current definition for
+-- get/read, the new revision for save.
+CREATE OR ALTER PROCEDURE sila_web.report_studio_library
+    @UserNo bigint,@CanAdmin bit,@Action varchar(32),@Payload nvarchar(max),@RequestID uniqueidentifier
+AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @report bigint=TRY_CONVERT(bigint,JSON_VALUE(@Payload,'$.report_id')),@revision int,@definition nvarchar(max);
+    IF @Action IN('get','read')
+    BEGIN
+        SELECT @revision=s.CurrentRevision,@definition=r.DefinitionJson
+        FROM sila_web.StudioReport s JOIN sila_web.StudioRevision r ON r.ReportID=s.ReportID AND r.Revision=s.CurrentRevision
+        WHERE s.ReportID=@report AND (@CanAdmin=1 OR ISNULL(s.OwnerUserNo,@UserNo)=@UserNo);
+        IF @definition IS NULL THROW 51452,'REPORT_STUDIO_NOT_FOUND',1;
+        SELECT N'{"report_id":'+CONVERT(nvarchar(20),@report)+N',"revision":'+CONVERT(nvarchar(20),@revision)+N',"definition":'+@definition+N'}';
+        RETURN;
+    END
+    IF @Action='save'
+    BEGIN
+        SET @definition=JSON_QUERY(@Payload,'$.definition');
+        IF @definition IS NULL THROW 51453,'REPORT_STUDIO_DEFINITION_MISSING',1;
+        IF @report IS NULL
+        BEGIN
+            INSERT sila_web.StudioReport(CurrentRevision,OwnerUserNo) VALUES(0,@UserNo);
+            SET @report=SCOPE_IDENTITY();
+        END
+        ELSE IF NOT EXISTS(SELECT 1 FROM sila_web.StudioReport WHERE ReportID=@report AND (@CanAdmin=1 OR ISNULL(OwnerUserNo,@UserNo)=@UserNo))
+            THROW 51433,'WEB_PERMISSION_DENIED',1;
+        SELECT @revision=CurrentRevision+1 FROM sila_web.StudioReport WITH(UPDLOCK) WHERE ReportID=@report;
+        INSERT sila_web.StudioRevision(ReportID,Revision,DefinitionJson) VALUES(@report,@revision,@definition);
+        UPDATE sila_web.StudioReport SET CurrentRevision=@revision WHERE ReportID=@report;
+        SELECT N'{"report_id":'+CONVERT(nvarchar(20),@report)+N',"revision":'+CONVERT(nvarchar(20),@revision)+N'}';
+        RETURN;
+    END;
+    THROW 51450,'REPORT_STUDIO_ACTION_UNAVAILABLE',1;
+END
+GO
+-- The names a studio report may filter on.
+CREATE OR ALTER VIEW sila_web.v1_report_accounts
+AS
+SELECT t.TreeID,t.TreeName,t.TreeNum FROM dbo.TblTree t WHERE ISNULL(t.Del,0)=0;
+GO
+CREATE OR ALTER VIEW sila_web.v1_currencies
+AS
+SELECT c.CurrID,c.CurrName FROM dbo.TblCurrency c;
+GO
+CREATE OR ALTER VIEW sila_web.v1_report_branches
+AS
+SELECT CONVERT(bigint,b.BranchID) Id,CONVERT(nvarchar(200),b.BranchName) Name,CONVERT(nvarchar(30),b.BranchID) Number FROM dbo.TblBranch b;
+GO
+CREATE OR ALTER VIEW sila_web.v1_report_costcenters
+AS
+SELECT CONVERT(bigint,c.TreeCostID) Id,CONVERT(nvarchar(200),c.TreeCostName) Name,CONVERT(nvarchar(30),c.TreeCostNo) Number FROM dbo.TblTreeCost c;
+GO
+CREATE OR ALTER VIEW sila_web.v1_report_projects
+AS
+SELECT CONVERT(bigint,p.ProjectID) Id,CONVERT(nvarchar(200),p.ProjectName) Name,CONVERT(nvarchar(30),p.ProjectNo) Number FROM dbo.TblProject p;
+GO
