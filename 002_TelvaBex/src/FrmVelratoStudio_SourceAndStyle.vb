@@ -85,11 +85,11 @@ Friend NotInheritable Class VelratoReportScopedReader
                     ' The web session key must be set before the v1_ctx query, and the privacy key
                     ' is cleared first.
                     VelratoStoreRepository.Exec(Conn, Nothing,
-                        "EXEC sys.sp_set_session_context @key=N'velrato_privacy_session',@value=NULL; " &
-                        "EXEC sys.sp_set_session_context @key=N'velrato_web_session',@value=@session",
+                        "EXEC sys.sp_set_session_context @key=N'sila_privacy_session',@value=NULL; " &
+                        "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@session",
                         "@session", ctx.WebSessionID)
                     Dim current = Convert.ToInt64(VelratoStoreRepository.Scalar(Conn, Nothing,
-                        "SELECT COUNT(*) FROM velrato_web.v1_ctx() WHERE UserNo=@actor AND SessionID=@session",
+                        "SELECT COUNT(*) FROM sila_web.v1_ctx() WHERE UserNo=@actor AND SessionID=@session",
                         "@actor", ctx.Actor, "@session", ctx.WebSessionID), CultureInfo.InvariantCulture)
                     ' Exactly one matching row is accepted. Zero or several rows deny the read.
                     If current <> 1L Then Throw New UnauthorizedAccessException()

@@ -204,7 +204,7 @@ Public NotInheritable Class VelratoAgentColumnPolicy
             Using sql As New SqlClient.SqlConnection(connection)
                 sql.Open()
                 Using cmd As New SqlClient.SqlCommand(
-                    "IF OBJECT_ID(N'velrato_web.ReportCatalog',N'U') IS NOT NULL SELECT Columns FROM velrato_web.ReportCatalog WHERE Enabled=1", sql)
+                    "IF OBJECT_ID(N'sila_web.ReportCatalog',N'U') IS NOT NULL SELECT Columns FROM sila_web.ReportCatalog WHERE Enabled=1", sql)
                     cmd.CommandTimeout = 15
                     Using dr As SqlClient.SqlDataReader = cmd.ExecuteReader()
                         Dim sums As New HashSet(Of String)(StringComparer.Ordinal)

@@ -15,7 +15,7 @@ Public NotInheritable Class VelratoBranchMailboxSnapshotMaker
     End Sub
 
     ''' <summary>
-    ''' The public and private key pair, read from the company's velrato_web.DesktopOfflineKey.
+    ''' The public and private key pair, read from the company's sila_web.DesktopOfflineKey.
     ''' False + empty strings when the table is missing or the pair is not stored.
     ''' </summary>
     Friend Shared Function ReadCompanyKeys(companyConnectionString As String,
@@ -31,8 +31,8 @@ Public NotInheritable Class VelratoBranchMailboxSnapshotMaker
                 ' When the table is missing, the guard produces no result set. Read() then returns
                 ' False instead of the query throwing.
                 Using command As SqlClient.SqlCommand = New SqlClient.SqlCommand(
-                    "IF OBJECT_ID(N'velrato_web.DesktopOfflineKey',N'U') IS NOT NULL " &
-                    "SELECT PublicKey,PrivateKey FROM velrato_web.DesktopOfflineKey WHERE Id=1",
+                    "IF OBJECT_ID(N'sila_web.DesktopOfflineKey',N'U') IS NOT NULL " &
+                    "SELECT PublicKey,PrivateKey FROM sila_web.DesktopOfflineKey WHERE Id=1",
                     connection) With {.CommandTimeout = 30}
                     Using reader As SqlClient.SqlDataReader = command.ExecuteReader()
                         ' Only row Id=1 is read. A NULL in either column counts as not stored.
@@ -54,7 +54,7 @@ Public NotInheritable Class VelratoBranchMailboxSnapshotMaker
     End Function
 
     ''' <summary>
-    ''' Active desktop devices with signing keys in the company's velrato_web.PosDevice, plus
+    ''' Active desktop devices with signing keys in the company's sila_web.PosDevice, plus
     ''' the branch of the device's user from dbo.TblUser. DeviceName and BranchID are read
     ''' only when the columns exist, so an older company database still lists devices.
     ''' </summary>
@@ -68,12 +68,12 @@ Public NotInheritable Class VelratoBranchMailboxSnapshotMaker
             ' The probe returns one row. Column 0 is 0 when the table or any filtered column is
             ' missing, which gives an empty list. Columns 1 and 2 flag the optional columns.
             Using command As SqlClient.SqlCommand = New SqlClient.SqlCommand(
-                "SELECT CASE WHEN OBJECT_ID(N'velrato_web.PosDevice',N'U') IS NULL OR " &
-                "COL_LENGTH(N'velrato_web.PosDevice',N'Kind') IS NULL OR " &
-                "COL_LENGTH(N'velrato_web.PosDevice',N'SignKey') IS NULL OR " &
-                "COL_LENGTH(N'velrato_web.PosDevice',N'Released') IS NULL " &
+                "SELECT CASE WHEN OBJECT_ID(N'sila_web.PosDevice',N'U') IS NULL OR " &
+                "COL_LENGTH(N'sila_web.PosDevice',N'Kind') IS NULL OR " &
+                "COL_LENGTH(N'sila_web.PosDevice',N'SignKey') IS NULL OR " &
+                "COL_LENGTH(N'sila_web.PosDevice',N'Released') IS NULL " &
                 "THEN 0 ELSE 1 END," &
-                "CASE WHEN COL_LENGTH(N'velrato_web.PosDevice',N'DeviceName') IS NULL THEN 0 ELSE 1 END," &
+                "CASE WHEN COL_LENGTH(N'sila_web.PosDevice',N'DeviceName') IS NULL THEN 0 ELSE 1 END," &
                 "CASE WHEN COL_LENGTH(N'dbo.TblUser',N'BranchID') IS NULL THEN 0 ELSE 1 END",
                 connection) With {.CommandTimeout = 30}
                 Using reader As SqlClient.SqlDataReader = command.ExecuteReader()
@@ -95,7 +95,7 @@ Public NotInheritable Class VelratoBranchMailboxSnapshotMaker
             ' non-empty SignKey are listed, ordered by DeviceCode.
             Dim statement As String = "SELECT CONVERT(varchar(36),d.DeviceKey),CONVERT(int,d.DeviceCode)," &
                                       "CONVERT(nvarchar(max),d.SignKey)," & nameSelect & "," & branchSelect &
-                                      " FROM velrato_web.PosDevice d " & join &
+                                      " FROM sila_web.PosDevice d " & join &
                                       "WHERE d.Kind='desktop' AND ISNULL(d.Released,0)=0 AND " &
                                       "ISNULL(CONVERT(nvarchar(max),d.SignKey),N'')<>N'' ORDER BY d.DeviceCode"
             Using command As SqlClient.SqlCommand = New SqlClient.SqlCommand(statement, connection) With {.CommandTimeout = 30}

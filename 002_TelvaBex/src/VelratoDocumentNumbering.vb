@@ -328,7 +328,7 @@ Public NotInheritable Class VelratoDocumentNumbering
         ' $1 is the identity column named in the placeholder. Records that this desktop device
         ' itself sent, with a request that is done or awaiting approval, are not counted.
         ' Requests of the branch.doc.* kinds are still counted.
-        Return Regex.Replace(text, "\{own:([^}]+)\}", " AND NOT EXISTS(SELECT 1 FROM velrato_web.Request r WHERE r.Origin='desktop' AND r.OfflineDevice=@dev AND r.Kind NOT LIKE 'branch.doc.%' AND r.SheetID=@s AND r.DocumentID=$1 AND r.State IN('done','awaiting_approval'))")
+        Return Regex.Replace(text, "\{own:([^}]+)\}", " AND NOT EXISTS(SELECT 1 FROM sila_web.Request r WHERE r.Origin='desktop' AND r.OfflineDevice=@dev AND r.Kind NOT LIKE 'branch.doc.%' AND r.SheetID=@s AND r.DocumentID=$1 AND r.State IN('done','awaiting_approval'))")
     End Function
 
     ''' <summary>Whether the number is already used in the sheet: 1 = used, 0 = free,

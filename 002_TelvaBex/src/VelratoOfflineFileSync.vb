@@ -603,7 +603,7 @@ Public NotInheritable Class VelratoOfflineFileSync
             '  and its sign key.
             Dim signKey As String = Nothing
             Dim deviceNo As Integer = 0
-            Using cmd As New SqlCommand("SELECT DeviceCode,ISNULL(Kind,''),ISNULL(Released,0),ISNULL(SignKey,N'') FROM velrato_web.PosDevice WHERE DeviceKey=@k", conn)
+            Using cmd As New SqlCommand("SELECT DeviceCode,ISNULL(Kind,''),ISNULL(Released,0),ISNULL(SignKey,N'') FROM sila_web.PosDevice WHERE DeviceKey=@k", conn)
                 cmd.Parameters.Add("@k", SqlDbType.UniqueIdentifier).Value = hdr.DeviceKey
                 Using rd As SqlDataReader = cmd.ExecuteReader()
                     If Not rd.Read() Then Return Refuse(result, "device_unknown")
@@ -634,7 +634,7 @@ Public NotInheritable Class VelratoOfflineFileSync
             End If
             Dim companyPublic As String = Nothing
             Dim companyPrivate As String = Nothing
-            Using cmd As New SqlCommand("SELECT PublicKey,PrivateKey FROM velrato_web.DesktopOfflineKey WHERE Id=1", conn)
+            Using cmd As New SqlCommand("SELECT PublicKey,PrivateKey FROM sila_web.DesktopOfflineKey WHERE Id=1", conn)
                 Using rd As SqlDataReader = cmd.ExecuteReader()
                     If Not rd.Read() Then Return RefuseAudited(conn, actor, result, hdr, "company_key_missing")
                     companyPublic = Convert.ToString(rd.GetValue(0), CultureInfo.InvariantCulture)
@@ -862,7 +862,7 @@ Public NotInheritable Class VelratoOfflineFileSync
             ' Inserts without Detail when the Audit table has no Detail column. The Detail
             ' insert goes through sp_executesql, so the batch still compiles when that column
             ' is absent.
-            Using cmd As New SqlCommand("IF COL_LENGTH(N'velrato_web.Audit',N'Detail') IS NULL INSERT velrato_web.Audit(Actor,Action,EntityID) VALUES(@u,@a,@e) ELSE EXEC sys.sp_executesql N'INSERT velrato_web.Audit(Actor,Action,EntityID,Detail) VALUES(@u,@a,@e,@d)',N'@u bigint,@a nvarchar(60),@e nvarchar(100),@d nvarchar(max)',@u=@u,@a=@a,@e=@e,@d=@d", c)
+            Using cmd As New SqlCommand("IF COL_LENGTH(N'sila_web.Audit',N'Detail') IS NULL INSERT sila_web.Audit(Actor,Action,EntityID) VALUES(@u,@a,@e) ELSE EXEC sys.sp_executesql N'INSERT sila_web.Audit(Actor,Action,EntityID,Detail) VALUES(@u,@a,@e,@d)',N'@u bigint,@a nvarchar(60),@e nvarchar(100),@d nvarchar(max)',@u=@u,@a=@a,@e=@e,@d=@d", c)
                 cmd.Parameters.Add("@u", SqlDbType.BigInt).Value = actor
                 cmd.Parameters.Add("@a", SqlDbType.NVarChar, 60).Value = action
                 cmd.Parameters.Add("@e", SqlDbType.NVarChar, 100).Value = hdr.DeviceCode

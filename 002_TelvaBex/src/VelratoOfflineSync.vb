@@ -130,14 +130,14 @@ Public NotInheritable Class VelratoOfflineSync
                 ' The first registration also creates the company-wide key pair;
                 ' once it exists, none is sent again.
                 Dim companyPublicExists As Object = VelratoStoreRepository.Scalar(connection, Nothing,
-                    "SELECT PublicKey FROM velrato_web.DesktopOfflineKey WHERE Id=1")
+                    "SELECT PublicKey FROM sila_web.DesktopOfflineKey WHERE Id=1")
                 Dim companyKey As VelratoOfflineKeyPair = Nothing
                 ' A NULL column and a missing row both count as "no company key yet".
                 If companyPublicExists Is Nothing OrElse IsDBNull(companyPublicExists) Then
                     companyKey = VelratoOfflineCrypto.CreateRsaKeyPair()
                 End If
 
-                Using cmd = New SqlCommand("velrato_web.v1_desktop_device_register", connection)
+                Using cmd = New SqlCommand("sila_web.v1_desktop_device_register", connection)
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandTimeout = 60
                     cmd.Parameters.Add("@DeviceKey", SqlDbType.UniqueIdentifier).Value = deviceKey
@@ -288,7 +288,7 @@ Public NotInheritable Class VelratoOfflineSync
     Friend Shared Function Submit(ByVal connection As SqlConnection, ByVal deviceKey As Guid,
                                   ByVal entry As SilaOfflineEntry, ByVal voided As Boolean,
                                   Optional sendDepositClock As Boolean = True) As String
-        Using command = New SqlCommand("velrato_web.v1_desktop_submit", connection)
+        Using command = New SqlCommand("sila_web.v1_desktop_submit", connection)
             command.CommandType = CommandType.StoredProcedure
             command.CommandTimeout = 120
             command.Parameters.Add("@DeviceKey", SqlDbType.UniqueIdentifier).Value = deviceKey
@@ -379,7 +379,7 @@ Public NotInheritable Class VelratoOfflineSync
             ' The single-row UPDATE succeeds only while the lease is free or expired, so at most
             ' one caller gets 1 row affected. The lease lasts two minutes of database time.
             Using acquire = VelratoStoreRepository.Cmd(connection, Nothing,
-                "UPDATE velrato_web.WorkerLease SET Token=@t,UntilUtc=DATEADD(minute,2,SYSUTCDATETIME()) WHERE Id=1 AND (UntilUtc IS NULL OR UntilUtc<SYSUTCDATETIME())",
+                "UPDATE sila_web.WorkerLease SET Token=@t,UntilUtc=DATEADD(minute,2,SYSUTCDATETIME()) WHERE Id=1 AND (UntilUtc IS NULL OR UntilUtc<SYSUTCDATETIME())",
                 "@t", owner)
                 acquired = acquire.ExecuteNonQuery() = 1
             End Using
@@ -387,7 +387,7 @@ Public NotInheritable Class VelratoOfflineSync
                 ' sp_executesql defers compiling the UPDATE, so the batch still runs on a database
                 ' without the WakeRequestedUtc column. Only the first wake time is kept.
                 VelratoStoreRepository.Exec(connection, Nothing,
-                    "IF COL_LENGTH(N'velrato_web.Settings',N'WakeRequestedUtc') IS NOT NULL EXEC sys.sp_executesql N'UPDATE velrato_web.Settings SET WakeRequestedUtc=SYSUTCDATETIME() WHERE Id=1 AND WakeRequestedUtc IS NULL'")
+                    "IF COL_LENGTH(N'sila_web.Settings',N'WakeRequestedUtc') IS NOT NULL EXEC sys.sp_executesql N'UPDATE sila_web.Settings SET WakeRequestedUtc=SYSUTCDATETIME() WHERE Id=1 AND WakeRequestedUtc IS NULL'")
                 result.Status = "waiting"
                 Return result
             End If
@@ -403,7 +403,7 @@ Public NotInheritable Class VelratoOfflineSync
                     ' must therefore finish within two minutes, or the next pass reports
                     ' "lease_lost".
                     Using renew = VelratoStoreRepository.Cmd(connection, Nothing,
-                        "UPDATE velrato_web.WorkerLease SET UntilUtc=DATEADD(minute,2,SYSUTCDATETIME()) WHERE Id=1 AND Token=@t AND UntilUtc>SYSUTCDATETIME()", "@t", owner)
+                        "UPDATE sila_web.WorkerLease SET UntilUtc=DATEADD(minute,2,SYSUTCDATETIME()) WHERE Id=1 AND Token=@t AND UntilUtc>SYSUTCDATETIME()", "@t", owner)
                         renewed = renew.ExecuteNonQuery()
                     End Using
                     If renewed <> 1 Then
@@ -422,7 +422,7 @@ Public NotInheritable Class VelratoOfflineSync
                 ' within two minutes.
                 Try
                     VelratoStoreRepository.Exec(connection, Nothing,
-                        "UPDATE velrato_web.WorkerLease SET Token=NULL,UntilUtc=NULL WHERE Id=1 AND Token=@t", "@t", owner)
+                        "UPDATE sila_web.WorkerLease SET Token=NULL,UntilUtc=NULL WHERE Id=1 AND Token=@t", "@t", owner)
                 Catch ex As SqlException
                 End Try
             End Try
@@ -470,7 +470,7 @@ Public NotInheritable Class VelratoOfflineSync
                     Next
 
                     Dim table As DataTable
-                    Using command = New SqlCommand("velrato_web.v1_desktop_status", connection)
+                    Using command = New SqlCommand("sila_web.v1_desktop_status", connection)
                         command.CommandType = CommandType.StoredProcedure
                         command.CommandTimeout = 120
                         command.Parameters.Add("@DeviceKey", SqlDbType.UniqueIdentifier).Value = deviceKey

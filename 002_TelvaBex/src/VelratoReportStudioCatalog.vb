@@ -21,8 +21,8 @@ Friend NotInheritable Class VelratoReportStudioCatalog
             connection.Open()
             ' The session key is set on this same connection before the SELECT, because the view
             ' is read under it. Running the SELECT on another connection would not carry it.
-            VelratoStoreRepository.Exec(connection, Nothing, "EXEC sys.sp_set_session_context @key=N'velrato_web_session',@value=@session", "@session", context.WebSessionID)
-            Dim table = VelratoStoreRepository.Table(connection, Nothing, "SELECT * FROM velrato_web.v1_report_catalog ORDER BY SortOrder,ReportKey")
+            VelratoStoreRepository.Exec(connection, Nothing, "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@session", "@session", context.WebSessionID)
+            Dim table = VelratoStoreRepository.Table(connection, Nothing, "SELECT * FROM sila_web.v1_report_catalog ORDER BY SortOrder,ReportKey")
             For Each row As DataRow In table.Rows
                 ' These keys are skipped here because the loops after the connection closes add
                 ' them. Keeping them would list those reports twice.

@@ -281,14 +281,14 @@ Public NotInheritable Class VelratoReportStudioContext
                 ' the context query below must run on the same open connection.
                 VelratoStoreRepository.Exec(
                     conn, Nothing,
-                    "EXEC sys.sp_set_session_context @key=N'velrato_web_session',@value=@session",
+                    "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@session",
                     "@session", sessionId)
                 ' A session without a branch gets branch 0.
                 Dim context = VelratoStoreRepository.Table(
                     conn, Nothing,
                     "SELECT c.UserNo,ISNULL(s.BranchID,0) BranchID " &
-                    "FROM velrato_web.v1_ctx() c " &
-                    "JOIN velrato_web.Session s ON s.SessionID=c.SessionID " &
+                    "FROM sila_web.v1_ctx() c " &
+                    "JOIN sila_web.Session s ON s.SessionID=c.SessionID " &
                     "WHERE c.SessionID=@session",
                     "@session", sessionId)
                 ' Exactly one row is required. None means the session is gone, and more than

@@ -228,11 +228,11 @@ Friend NotInheritable Class VelratoReportStudioEntityResolution
                 End If
             ElseIf context.IsWeb Then
                 Select Case kind
-                    Case "account" : source = "SELECT TreeID Id,TreeName Name,TreeNum Number,N'' ParentName FROM velrato_web.v1_report_accounts"
-                    Case "currency" : source = "SELECT CurrID Id,CurrName Name,N'' Number,N'' ParentName FROM velrato_web.v1_currencies"
-                    Case "branch" : source = "SELECT Id,Name,Number,N'' ParentName FROM velrato_web.v1_report_branches"
-                    Case "cost" : source = "SELECT Id,Name,Number,N'' ParentName FROM velrato_web.v1_report_costcenters"
-                    Case "project" : source = "SELECT Id,Name,Number,N'' ParentName FROM velrato_web.v1_report_projects"
+                    Case "account" : source = "SELECT TreeID Id,TreeName Name,TreeNum Number,N'' ParentName FROM sila_web.v1_report_accounts"
+                    Case "currency" : source = "SELECT CurrID Id,CurrName Name,N'' Number,N'' ParentName FROM sila_web.v1_currencies"
+                    Case "branch" : source = "SELECT Id,Name,Number,N'' ParentName FROM sila_web.v1_report_branches"
+                    Case "cost" : source = "SELECT Id,Name,Number,N'' ParentName FROM sila_web.v1_report_costcenters"
+                    Case "project" : source = "SELECT Id,Name,Number,N'' ParentName FROM sila_web.v1_report_projects"
                     Case Else : Return New JArray
                 End Select
             Else
@@ -265,10 +265,10 @@ Friend NotInheritable Class VelratoReportStudioEntityResolution
             Using conn As New SqlClient.SqlConnection(builder.ConnectionString)
                 conn.Open()
                 If context.IsWeb Then
-                    VelratoStoreRepository.Exec(conn, Nothing, "EXEC sys.sp_set_session_context @key=N'velrato_web_session',@value=@session", "@session", context.WebSessionID)
+                    VelratoStoreRepository.Exec(conn, Nothing, "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@session", "@session", context.WebSessionID)
                     ' The session context just set must map back to the same actor. Any other user
                     ' number, or -1 when there is none, refuses the lookup.
-                    If Convert.ToInt64(VelratoStoreRepository.Scalar(conn, Nothing, "SELECT ISNULL((SELECT UserNo FROM velrato_web.v1_ctx()),-1)"), Globalization.CultureInfo.InvariantCulture) <> context.Actor Then Throw New UnauthorizedAccessException()
+                    If Convert.ToInt64(VelratoStoreRepository.Scalar(conn, Nothing, "SELECT ISNULL((SELECT UserNo FROM sila_web.v1_ctx()),-1)"), Globalization.CultureInfo.InvariantCulture) <> context.Actor Then Throw New UnauthorizedAccessException()
                 End If
                 Using tx = conn.BeginTransaction(IsolationLevel.Serializable)
                     SilaPermissionPriorPolicyStore.LockCompanyForRead(conn, tx)

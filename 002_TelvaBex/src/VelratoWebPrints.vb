@@ -102,7 +102,7 @@ Partial Public NotInheritable Class SilaWebPrints
                 Case "report"
                     Dim reportKey As String = Txt(job, "ReportKey")
                     Dim showRow = FirstRow(cs,
-                        "SELECT Title,Params FROM velrato_web.ReportCatalog WHERE ReportKey=@k",
+                        "SELECT Title,Params FROM sila_web.ReportCatalog WHERE ReportKey=@k",
                         "@k", reportKey)
                     ' Statement reports resolve the catalogue filters the same way the report
                     ' does. The name then carries the account and dates actually printed, not

@@ -311,7 +311,7 @@ Partial Public NotInheritable Class SilaWebRequests
         End If
         Dim capture = ReadFinancialMessage(connectionString, requestId, user, account, channel, kind)
         Dim ledger = VelratoStoreRepository.Table(
-            c, tx, "SELECT * FROM velrato_web.MessageAction WHERE RequestID=@r", "@r", requestId)
+            c, tx, "SELECT * FROM sila_web.MessageAction WHERE RequestID=@r", "@r", requestId)
         If ledger.Rows.Count = 1 Then
             Dim resumed = ResumeMessage(c, tx, connectionString, ledger.Rows(0), account, isClaim)
             If resumed IsNot Nothing Then Return resumed

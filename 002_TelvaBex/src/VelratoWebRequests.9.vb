@@ -115,7 +115,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim b = Convert.ToInt64(NumberOf(header, "BranchID"))
         ' A document without a branch counts as belonging to the main branch.
         If b <= 0 Then b = d.MainBranchID
-        If b <> d.CurrentBranchID AndAlso CountOf(c, tx, "SELECT COUNT(*) FROM velrato_web.v1_core_allowed_branches(@s) WHERE BranchID=@b", "@s", d.SessionID, "@b", b) = 0 Then _
+        If b <> d.CurrentBranchID AndAlso CountOf(c, tx, "SELECT COUNT(*) FROM sila_web.v1_core_allowed_branches(@s) WHERE BranchID=@b", "@s", d.SessionID, "@b", b) = 0 Then _
             Throw New SilaWebRejection("WEB_DOCUMENT_NOT_FOUND", "document_id")
     End Sub
 

@@ -81,13 +81,13 @@ Partial Public NotInheritable Class SilaWebRequests
         ' column of an existing table fails to compile.
         If actor.HasValue Then detail.Add("batch", True)
         ' The audit table may lack the Detail column on older schemas.
-        VelratoStoreRepository.Exec(c, tx, "SELECT TOP(0) RequestID,UserNo INTO #VelratoCountEnded FROM velrato_web.Request; " _
-            & "UPDATE velrato_web.Request SET State='done' OUTPUT inserted.RequestID,inserted.UserNo INTO #VelratoCountEnded " _
+        VelratoStoreRepository.Exec(c, tx, "SELECT TOP(0) RequestID,UserNo INTO #VelratoCountEnded FROM sila_web.Request; " _
+            & "UPDATE sila_web.Request SET State='done' OUTPUT inserted.RequestID,inserted.UserNo INTO #VelratoCountEnded " _
             & "WHERE State='awaiting_approval' AND Kind='stock.count.submit' AND ISNULL(DocumentID,0)=@d AND ISNULL(SheetID,0)=@s AND RequestID<>@id; " _
             & "IF EXISTS(SELECT 1 FROM #VelratoCountEnded) BEGIN " _
-            & "IF COL_LENGTH(N'velrato_web.Audit',N'Detail') IS NULL " _
-            & "INSERT velrato_web.Audit(Actor,Action,EntityID) SELECT CASE WHEN @own=1 THEN e.UserNo ELSE @u END,@a,CONVERT(nvarchar(100),e.RequestID) FROM #VelratoCountEnded e " _
-            & "ELSE EXEC sys.sp_executesql N'INSERT velrato_web.Audit(Actor,Action,EntityID,Detail) SELECT CASE WHEN @own=1 THEN e.UserNo ELSE @u END,@a,CONVERT(nvarchar(100),e.RequestID),@j FROM #VelratoCountEnded e',N'@u bigint,@own int,@a nvarchar(60),@j nvarchar(max)',@u=@u,@own=@own,@a=@a,@j=@j END; " _
+            & "IF COL_LENGTH(N'sila_web.Audit',N'Detail') IS NULL " _
+            & "INSERT sila_web.Audit(Actor,Action,EntityID) SELECT CASE WHEN @own=1 THEN e.UserNo ELSE @u END,@a,CONVERT(nvarchar(100),e.RequestID) FROM #VelratoCountEnded e " _
+            & "ELSE EXEC sys.sp_executesql N'INSERT sila_web.Audit(Actor,Action,EntityID,Detail) SELECT CASE WHEN @own=1 THEN e.UserNo ELSE @u END,@a,CONVERT(nvarchar(100),e.RequestID),@j FROM #VelratoCountEnded e',N'@u bigint,@own int,@a nvarchar(60),@j nvarchar(max)',@u=@u,@own=@own,@a=@a,@j=@j END; " _
             & "DROP TABLE #VelratoCountEnded;", "@u", If(actor.HasValue, actor.Value, 0L), "@own", If(actor.HasValue, 0, 1), "@a", If(actor.HasValue, "request_approved_batch", "request_approved_desktop"), "@j", detail.ToString(Newtonsoft.Json.Formatting.None), "@d", sessionId, "@s", sheetId, "@id", exceptRequest)
     End Sub
 
@@ -247,8 +247,8 @@ Partial Public NotInheritable Class SilaWebRequests
         Using c As New SqlConnection(connectionString)
             c.Open()
             ' Without the review storage there is nothing to compare.
-            If CountOf(c, Nothing, "SELECT CASE WHEN COL_LENGTH(N'velrato_web.Request',N'ResultJson') IS NULL THEN 0 ELSE 1 END") <> 1 Then Return False
-            Dim text As String = Convert.ToString(VelratoStoreRepository.Scalar(c, Nothing, "EXEC sys.sp_executesql N'SELECT CONVERT(nvarchar(max),ResultJson) FROM velrato_web.Request WHERE RequestID=@id',N'@id uniqueidentifier',@id=@id", "@id", requestId), System.Globalization.CultureInfo.InvariantCulture)
+            If CountOf(c, Nothing, "SELECT CASE WHEN COL_LENGTH(N'sila_web.Request',N'ResultJson') IS NULL THEN 0 ELSE 1 END") <> 1 Then Return False
+            Dim text As String = Convert.ToString(VelratoStoreRepository.Scalar(c, Nothing, "EXEC sys.sp_executesql N'SELECT CONVERT(nvarchar(max),ResultJson) FROM sila_web.Request WHERE RequestID=@id',N'@id uniqueidentifier',@id=@id", "@id", requestId), System.Globalization.CultureInfo.InvariantCulture)
             If String.IsNullOrWhiteSpace(text) Then Return False
             Try
                 Dim review As JArray = TryCast(JObject.Parse(text)("review"), JArray)
@@ -271,7 +271,7 @@ Partial Public NotInheritable Class SilaWebRequests
     ''' as older.
     ''' </summary>
     Private Shared Function DesktopApproveDependsOnWaiting(ByVal c As SqlConnection, ByVal requestId As Guid, ByVal kind As String) As Boolean
-        Dim source As DataTable = VelratoStoreRepository.Table(c, Nothing, "SELECT ISNULL(CapturedUtc,SYSUTCDATETIME()) CapturedUtc,ISNULL(ReceivedUtc,SYSUTCDATETIME()) ReceivedUtc,ISNULL(SheetID,0) SheetID,ISNULL(DocumentID,0) DocumentID,ISNULL(UserNo,0) UserNo FROM velrato_web.Request WHERE RequestID=@id", "@id", requestId)
+        Dim source As DataTable = VelratoStoreRepository.Table(c, Nothing, "SELECT ISNULL(CapturedUtc,SYSUTCDATETIME()) CapturedUtc,ISNULL(ReceivedUtc,SYSUTCDATETIME()) ReceivedUtc,ISNULL(SheetID,0) SheetID,ISNULL(DocumentID,0) DocumentID,ISNULL(UserNo,0) UserNo FROM sila_web.Request WHERE RequestID=@id", "@id", requestId)
         ' An unknown request blocks nothing.
         If source.Rows.Count <> 1 Then Return False
         Dim captured As Date = Convert.ToDateTime(source.Rows(0)("CapturedUtc"), System.Globalization.CultureInfo.InvariantCulture)
@@ -287,7 +287,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' Without a positive TreeCurrID nothing blocks.
             If drawer Is Nothing OrElse IsDBNull(drawer) OrElse Convert.ToInt64(drawer, System.Globalization.CultureInfo.InvariantCulture) <= 0L Then Return False
             ' Only other requests whose TblEsal row still waits and is not deleted count.
-            Return CountOf(c, Nothing, "SELECT COUNT(*) FROM velrato_web.Request r JOIN dbo.TblEsal e ON e.EsalID=ISNULL(r.DocumentID,0) AND e.DocumentType=ISNULL(r.SheetID,0) JOIN dbo.TblTree t ON t.TreeID=CASE WHEN r.Kind='currency.purchase' THEN ISNULL(e.TreeID_ma,0) ELSE ISNULL(e.TreeID_da,0) END WHERE r.State='awaiting_approval' AND r.Kind IN('currency.purchase','currency.sale') AND r.RequestID<>@id AND ISNULL(r.DocumentID,0)>0 AND ISNULL(e.DocumentWait,0)=1 AND ISNULL(e.Del,0)<>1 AND " & olderKey & " AND ISNULL(t.TreeCurrID,0)=@curr", "@id", requestId, "@cap", captured, "@rec", receivedAt, "@curr", drawer) > 0
+            Return CountOf(c, Nothing, "SELECT COUNT(*) FROM sila_web.Request r JOIN dbo.TblEsal e ON e.EsalID=ISNULL(r.DocumentID,0) AND e.DocumentType=ISNULL(r.SheetID,0) JOIN dbo.TblTree t ON t.TreeID=CASE WHEN r.Kind='currency.purchase' THEN ISNULL(e.TreeID_ma,0) ELSE ISNULL(e.TreeID_da,0) END WHERE r.State='awaiting_approval' AND r.Kind IN('currency.purchase','currency.sale') AND r.RequestID<>@id AND ISNULL(r.DocumentID,0)>0 AND ISNULL(e.DocumentWait,0)=1 AND ISNULL(e.Del,0)<>1 AND " & olderKey & " AND ISNULL(t.TreeCurrID,0)=@curr", "@id", requestId, "@cap", captured, "@rec", receivedAt, "@curr", drawer) > 0
         ElseIf String.Equals(kind, "settlement.cash", StringComparison.Ordinal) OrElse String.Equals(kind, "settlement.card", StringComparison.Ordinal) Then
             ' A settlement waits behind any older waiting document of the same
             ' shift.
@@ -299,7 +299,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' Another request belongs to the shift when its invoice, voucher or journal row still
             ' waits on that shift and is not deleted.
             Const shiftedWaiting As String = "(EXISTS(SELECT 1 FROM dbo.TblFatora f WHERE f.FatoraID=ISNULL(r.DocumentID,0) AND f.DocumentType=ISNULL(r.SheetID,0) AND f.ShiftID=@shift AND ISNULL(f.DocumentWait,0)=1 AND ISNULL(f.Del,0)<>1) OR EXISTS(SELECT 1 FROM dbo.TblEsal e WHERE e.EsalID=ISNULL(r.DocumentID,0) AND e.DocumentType=ISNULL(r.SheetID,0) AND e.ShiftID=@shift AND ISNULL(e.DocumentWait,0)=1 AND ISNULL(e.Del,0)<>1) OR EXISTS(SELECT 1 FROM dbo.TblQaidNo q WHERE q.QaidID=(SELECT TOP(1) n.QaidID FROM dbo.TblQaidNo n WHERE n.DocumentType=ISNULL(r.SheetID,0) AND n.DocumentID=ISNULL(r.DocumentID,0)) AND q.ShiftID=@shift AND ISNULL(q.DocumentWait,0)=1 AND ISNULL(q.Del,0)<>1))"
-            Return CountOf(c, Nothing, "SELECT COUNT(*) FROM velrato_web.Request r WHERE r.State='awaiting_approval' AND r.RequestID<>@id AND " & olderKey & " AND r.Kind IN('sale.invoice','sale.return','receipt.collection','receipt.payment','purchase.return','currency.purchase','currency.sale','financialtxn.entry','settlement.cash','settlement.card') AND " & shiftedWaiting, "@id", requestId, "@cap", captured, "@rec", receivedAt, "@shift", shiftId) > 0
+            Return CountOf(c, Nothing, "SELECT COUNT(*) FROM sila_web.Request r WHERE r.State='awaiting_approval' AND r.RequestID<>@id AND " & olderKey & " AND r.Kind IN('sale.invoice','sale.return','receipt.collection','receipt.payment','purchase.return','currency.purchase','currency.sale','financialtxn.entry','settlement.cash','settlement.card') AND " & shiftedWaiting, "@id", requestId, "@cap", captured, "@rec", receivedAt, "@shift", shiftId) > 0
         End If
         ' Other kinds are never held for order.
         Return False

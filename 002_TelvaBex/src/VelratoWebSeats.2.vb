@@ -596,7 +596,7 @@ Public NotInheritable Class VelratoWebSeats
 
     Public Shared Function HasSeatColumns(c As SqlConnection, Optional tx As SqlTransaction = Nothing) As Boolean
         ' All three columns must exist; any one missing means the seat schema is not ready.
-        Dim value As Object = VelratoStoreRepository.Scalar(c, tx, "SELECT CASE WHEN COL_LENGTH(N'velrato_web.UserAccess',N'AiEnabled') IS NOT NULL AND COL_LENGTH(N'velrato_web.UserAccess',N'WebSeatOverflow') IS NOT NULL AND COL_LENGTH(N'velrato_web.Settings',N'SeatsWebTotal') IS NOT NULL THEN 1 ELSE 0 END")
+        Dim value As Object = VelratoStoreRepository.Scalar(c, tx, "SELECT CASE WHEN COL_LENGTH(N'sila_web.UserAccess',N'AiEnabled') IS NOT NULL AND COL_LENGTH(N'sila_web.UserAccess',N'WebSeatOverflow') IS NOT NULL AND COL_LENGTH(N'sila_web.Settings',N'SeatsWebTotal') IS NOT NULL THEN 1 ELSE 0 END")
         Return value IsNot Nothing AndAlso Convert.ToInt32(value, CultureInfo.InvariantCulture) = 1
     End Function
 
@@ -644,14 +644,14 @@ Public NotInheritable Class VelratoWebSeats
                 Dim seatCol As String = If(current = WebKind, "WebSeatUtc", "AiSeatUtc")
                 Dim overCol As String = If(current = WebKind, "WebSeatOverflow", "AiSeatOverflow")
 
-                Dim users As DataTable = VelratoStoreRepository.Table(c, Nothing, "SELECT UserNo,WebEnabled,AiEnabled,WebSeatUtc,AiSeatUtc FROM velrato_web.UserAccess WHERE UserNo>0 ORDER BY UserNo")
+                Dim users As DataTable = VelratoStoreRepository.Table(c, Nothing, "SELECT UserNo,WebEnabled,AiEnabled,WebSeatUtc,AiSeatUtc FROM sila_web.UserAccess WHERE UserNo>0 ORDER BY UserNo")
                 Dim enabledUsers As New HashSet(Of Integer)()
                 For Each row As DataRow In users.Rows
                     Dim userNo As Integer = Convert.ToInt32(row("UserNo"), CultureInfo.InvariantCulture)
                     Dim enabled As Boolean = CBool(row(flag))
                     ' الذكاء الاصطناعي يلزمه دخول الويب.
                     If current = AiKind AndAlso enabled AndAlso Not CBool(row("WebEnabled")) Then
-                        VelratoStoreRepository.Exec(c, Nothing, "UPDATE velrato_web.UserAccess SET AiEnabled=0,AiSeatUtc=NULL,AiSeatOverflow=0,UpdatedBy=0,UpdatedAt=SYSUTCDATETIME() WHERE UserNo=@u", "@u", userNo)
+                        VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.UserAccess SET AiEnabled=0,AiSeatUtc=NULL,AiSeatOverflow=0,UpdatedBy=0,UpdatedAt=SYSUTCDATETIME() WHERE UserNo=@u", "@u", userNo)
                         enabled = False
                     End If
 
@@ -659,12 +659,12 @@ Public NotInheritable Class VelratoWebSeats
                         enabledUsers.Add(userNo)
                         If usable.ContainsKey(VelratoWebMemorySeatTransport.Key(current, userNo)) Then
                             ' ISNULL keeps the time the seat was first recorded.
-                            VelratoStoreRepository.Exec(c, Nothing, "UPDATE velrato_web.UserAccess SET " & seatCol & "=ISNULL(" & seatCol & ",SYSUTCDATETIME())," & overCol & "=0 WHERE UserNo=@u", "@u", userNo)
+                            VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.UserAccess SET " & seatCol & "=ISNULL(" & seatCol & ",SYSUTCDATETIME())," & overCol & "=0 WHERE UserNo=@u", "@u", userNo)
                         ElseIf Not IsDBNull(row(seatCol)) Then
                             ' كان للمستخدم مقعد ففقده: يُوقف.
                             If current = WebKind Then
-                                VelratoStoreRepository.Exec(c, Nothing, "UPDATE velrato_web.UserAccess SET WebEnabled=0,AiEnabled=0,WebSeatUtc=NULL,AiSeatUtc=NULL,WebSeatOverflow=0,AiSeatOverflow=0,UpdatedBy=0,UpdatedAt=SYSUTCDATETIME() WHERE UserNo=@u", "@u", userNo)
-                                VelratoStoreRepository.Exec(c, Nothing, "UPDATE velrato_web.Session SET RevokedUtc=SYSUTCDATETIME(),RevokedBy=0 WHERE UserNo=@u AND RevokedUtc IS NULL", "@u", userNo)
+                                VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.UserAccess SET WebEnabled=0,AiEnabled=0,WebSeatUtc=NULL,AiSeatUtc=NULL,WebSeatOverflow=0,AiSeatOverflow=0,UpdatedBy=0,UpdatedAt=SYSUTCDATETIME() WHERE UserNo=@u", "@u", userNo)
+                                VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.Session SET RevokedUtc=SYSUTCDATETIME(),RevokedBy=0 WHERE UserNo=@u AND RevokedUtc IS NULL", "@u", userNo)
                                 Dim aiKey As String = VelratoWebMemorySeatTransport.Key(AiKind, userNo)
                                 If usable.ContainsKey(aiKey) Then
                                     Dim freed As VelratoWebSeatResult = transport.Execute("release", AiKind, userNo)
@@ -673,9 +673,9 @@ Public NotInheritable Class VelratoWebSeats
                                     If freed.Succeeded Then Remember(counts, freed) : usable.Remove(aiKey)
                                 End If
                             Else
-                                VelratoStoreRepository.Exec(c, Nothing, "UPDATE velrato_web.UserAccess SET AiEnabled=0,AiSeatUtc=NULL,AiSeatOverflow=0,UpdatedBy=0,UpdatedAt=SYSUTCDATETIME() WHERE UserNo=@u", "@u", userNo)
+                                VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.UserAccess SET AiEnabled=0,AiSeatUtc=NULL,AiSeatOverflow=0,UpdatedBy=0,UpdatedAt=SYSUTCDATETIME() WHERE UserNo=@u", "@u", userNo)
                             End If
-                            VelratoStoreRepository.Exec(c, Nothing, "INSERT velrato_web.Audit(Actor,Action,EntityID) VALUES(0,@a,@id)", "@a", If(current = WebKind, "seat_lost_web", "seat_lost_ai"), "@id", userNo.ToString(CultureInfo.InvariantCulture))
+                            VelratoStoreRepository.Exec(c, Nothing, "INSERT sila_web.Audit(Actor,Action,EntityID) VALUES(0,@a,@id)", "@a", If(current = WebKind, "seat_lost_web", "seat_lost_ai"), "@id", userNo.ToString(CultureInfo.InvariantCulture))
                             ' Taking the user out of enabledUsers makes any seat of this kind
                             ' still listed for them an orphan candidate.
                             enabledUsers.Remove(userNo)
@@ -687,23 +687,23 @@ Public NotInheritable Class VelratoWebSeats
                                 ' The new seat is added with SinceUtc now, so the orphan pass
                                 ' below leaves it alone.
                                 usable(VelratoWebMemorySeatTransport.Key(current, userNo)) = New VelratoWebSeatEntry() With {.Kind = current, .UserNo = userNo, .SinceUtc = Date.UtcNow}
-                                VelratoStoreRepository.Exec(c, Nothing, "UPDATE velrato_web.UserAccess SET " & seatCol & "=SYSUTCDATETIME()," & overCol & "=0 WHERE UserNo=@u", "@u", userNo)
+                                VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.UserAccess SET " & seatCol & "=SYSUTCDATETIME()," & overCol & "=0 WHERE UserNo=@u", "@u", userNo)
                                 report.Acquired += 1
                             ElseIf acquire.Code = "SEATS_EXHAUSTED" Then
                                 ' لا مقعد متاح: يُوقف المستخدم، وإيقاف الويب يوقف الذكاء الاصطناعي معه.
                                 Remember(counts, acquire)
                                 If current = WebKind Then
-                                    VelratoStoreRepository.Exec(c, Nothing, "UPDATE velrato_web.UserAccess SET WebEnabled=0,AiEnabled=0,WebSeatUtc=NULL,AiSeatUtc=NULL,WebSeatOverflow=0,AiSeatOverflow=0,UpdatedBy=0,UpdatedAt=SYSUTCDATETIME() WHERE UserNo=@u", "@u", userNo)
-                                    VelratoStoreRepository.Exec(c, Nothing, "UPDATE velrato_web.Session SET RevokedUtc=SYSUTCDATETIME(),RevokedBy=0 WHERE UserNo=@u AND RevokedUtc IS NULL", "@u", userNo)
+                                    VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.UserAccess SET WebEnabled=0,AiEnabled=0,WebSeatUtc=NULL,AiSeatUtc=NULL,WebSeatOverflow=0,AiSeatOverflow=0,UpdatedBy=0,UpdatedAt=SYSUTCDATETIME() WHERE UserNo=@u", "@u", userNo)
+                                    VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.Session SET RevokedUtc=SYSUTCDATETIME(),RevokedBy=0 WHERE UserNo=@u AND RevokedUtc IS NULL", "@u", userNo)
                                     Dim aiKey As String = VelratoWebMemorySeatTransport.Key(AiKind, userNo)
                                     If usable.ContainsKey(aiKey) Then
                                         Dim freed As VelratoWebSeatResult = transport.Execute("release", AiKind, userNo)
                                         If freed.Succeeded Then Remember(counts, freed) : usable.Remove(aiKey)
                                     End If
                                 Else
-                                    VelratoStoreRepository.Exec(c, Nothing, "UPDATE velrato_web.UserAccess SET AiEnabled=0,AiSeatUtc=NULL,AiSeatOverflow=0,UpdatedBy=0,UpdatedAt=SYSUTCDATETIME() WHERE UserNo=@u", "@u", userNo)
+                                    VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.UserAccess SET AiEnabled=0,AiSeatUtc=NULL,AiSeatOverflow=0,UpdatedBy=0,UpdatedAt=SYSUTCDATETIME() WHERE UserNo=@u", "@u", userNo)
                                 End If
-                                VelratoStoreRepository.Exec(c, Nothing, "INSERT velrato_web.Audit(Actor,Action,EntityID) VALUES(0,@a,@id)", "@a", If(current = WebKind, "seat_none_web", "seat_none_ai"), "@id", userNo.ToString(CultureInfo.InvariantCulture))
+                                VelratoStoreRepository.Exec(c, Nothing, "INSERT sila_web.Audit(Actor,Action,EntityID) VALUES(0,@a,@id)", "@a", If(current = WebKind, "seat_none_web", "seat_none_ai"), "@id", userNo.ToString(CultureInfo.InvariantCulture))
                                 enabledUsers.Remove(userNo)
                                 report.Disabled += 1
                             End If
@@ -726,13 +726,13 @@ Public NotInheritable Class VelratoWebSeats
                 Next
 
                 ' This also clears seat markers for users switched off outside this sync.
-                VelratoStoreRepository.Exec(c, Nothing, "UPDATE velrato_web.UserAccess SET " & seatCol & "=NULL," & overCol & "=0 WHERE " & flag & "=0 AND (" & seatCol & " IS NOT NULL OR " & overCol & "<>0)")
+                VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.UserAccess SET " & seatCol & "=NULL," & overCol & "=0 WHERE " & flag & "=0 AND (" & seatCol & " IS NOT NULL OR " & overCol & "<>0)")
             Next
 
             ' This counts distinct users with a seat_none entry in the last 7 days who are still
             ' off: web off, or AI off for an AI entry. Users switched back on drop out of the
             ' count.
-            report.Overflow = Convert.ToInt32(VelratoStoreRepository.Scalar(c, Nothing, "SELECT COUNT(DISTINCT a.EntityID) FROM velrato_web.Audit a JOIN velrato_web.UserAccess u ON CONVERT(nvarchar(20),u.UserNo)=a.EntityID WHERE a.Action IN(N'seat_none_web',N'seat_none_ai') AND a.AtUtc>DATEADD(day,-7,SYSUTCDATETIME()) AND (u.WebEnabled=0 OR (a.Action=N'seat_none_ai' AND u.AiEnabled=0))"), CultureInfo.InvariantCulture)
+            report.Overflow = Convert.ToInt32(VelratoStoreRepository.Scalar(c, Nothing, "SELECT COUNT(DISTINCT a.EntityID) FROM sila_web.Audit a JOIN sila_web.UserAccess u ON CONVERT(nvarchar(20),u.UserNo)=a.EntityID WHERE a.Action IN(N'seat_none_web',N'seat_none_ai') AND a.AtUtc>DATEADD(day,-7,SYSUTCDATETIME()) AND (u.WebEnabled=0 OR (a.Action=N'seat_none_ai' AND u.AiEnabled=0))"), CultureInfo.InvariantCulture)
             ' A kind the service did not report passes Nothing, so COALESCE keeps its stored
             ' totals.
             WriteSummary(c, RouteName(transport.Route), If(counts.ContainsKey(WebKind), counts(WebKind), Nothing), If(counts.ContainsKey(AiKind), counts(AiKind), Nothing), report.Overflow)
@@ -772,21 +772,21 @@ Public NotInheritable Class VelratoWebSeats
     Private Shared Sub WriteSummary(c As SqlConnection, route As String, web As VelratoWebSeatKindCount, ai As VelratoWebSeatKindCount, overflow As Integer?)
         ' Only the settings row with Id 1 is touched. NULL parameters keep the old column value,
         ' while SeatsCheckedUtc is refreshed on every call.
-        VelratoStoreRepository.Exec(c, Nothing, "UPDATE velrato_web.Settings SET SeatsRoute=@r,SeatsWebTotal=COALESCE(@wt,SeatsWebTotal),SeatsWebFree=COALESCE(@wf,SeatsWebFree),SeatsAiTotal=COALESCE(@at,SeatsAiTotal),SeatsAiFree=COALESCE(@af,SeatsAiFree),SeatsOverflow=COALESCE(@o,SeatsOverflow),SeatsCheckedUtc=SYSUTCDATETIME() WHERE Id=1", "@r", route, "@wt", Value(If(web Is Nothing, CType(Nothing, Integer?), web.Total)), "@wf", Value(If(web Is Nothing, CType(Nothing, Integer?), web.Free)), "@at", Value(If(ai Is Nothing, CType(Nothing, Integer?), ai.Total)), "@af", Value(If(ai Is Nothing, CType(Nothing, Integer?), ai.Free)), "@o", Value(overflow))
+        VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.Settings SET SeatsRoute=@r,SeatsWebTotal=COALESCE(@wt,SeatsWebTotal),SeatsWebFree=COALESCE(@wf,SeatsWebFree),SeatsAiTotal=COALESCE(@at,SeatsAiTotal),SeatsAiFree=COALESCE(@af,SeatsAiFree),SeatsOverflow=COALESCE(@o,SeatsOverflow),SeatsCheckedUtc=SYSUTCDATETIME() WHERE Id=1", "@r", route, "@wt", Value(If(web Is Nothing, CType(Nothing, Integer?), web.Total)), "@wf", Value(If(web Is Nothing, CType(Nothing, Integer?), web.Free)), "@at", Value(If(ai Is Nothing, CType(Nothing, Integer?), ai.Total)), "@af", Value(If(ai Is Nothing, CType(Nothing, Integer?), ai.Free)), "@o", Value(overflow))
     End Sub
 
     Private Shared Sub WriteRoute(c As SqlConnection, route As String)
-        VelratoStoreRepository.Exec(c, Nothing, "UPDATE velrato_web.Settings SET SeatsRoute=@r,SeatsCheckedUtc=SYSUTCDATETIME() WHERE Id=1", "@r", route)
+        VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.Settings SET SeatsRoute=@r,SeatsCheckedUtc=SYSUTCDATETIME() WHERE Id=1", "@r", route)
     End Sub
 
     Public Shared Sub MarkWebRoute(c As SqlConnection, allowed As Boolean)
         If allowed Then
             ' The pause is cleared only when it is this class's code, so other pause codes stay.
-            VelratoStoreRepository.Exec(c, Nothing, "UPDATE velrato_web.Settings SET PausedCode=NULL WHERE Id=1 AND PausedCode=@p", "@p", LegacyPausedCode)
+            VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.Settings SET PausedCode=NULL WHERE Id=1 AND PausedCode=@p", "@p", LegacyPausedCode)
         Else
             ' The code is written only when it differs. The route is set to legacy only where the
             ' seat columns exist.
-            VelratoStoreRepository.Exec(c, Nothing, "UPDATE velrato_web.Settings SET PausedCode=@p WHERE Id=1 AND ISNULL(PausedCode,N'')<>@p", "@p", LegacyPausedCode)
+            VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.Settings SET PausedCode=@p WHERE Id=1 AND ISNULL(PausedCode,N'')<>@p", "@p", LegacyPausedCode)
             If HasSeatColumns(c) Then WriteRoute(c, "legacy")
         End If
     End Sub
@@ -795,9 +795,9 @@ Public NotInheritable Class VelratoWebSeats
         Using c As New SqlConnection(connection)
             c.Open()
             ' Without the AiEnabled column, every user counts as holding AI.
-            If IsDBNull(VelratoStoreRepository.Scalar(c, Nothing, "SELECT COL_LENGTH(N'velrato_web.UserAccess',N'AiEnabled')")) Then Return True
+            If IsDBNull(VelratoStoreRepository.Scalar(c, Nothing, "SELECT COL_LENGTH(N'sila_web.UserAccess',N'AiEnabled')")) Then Return True
             ' Both the web and AI flags must be on.
-            Dim value As Object = VelratoStoreRepository.Scalar(c, Nothing, "SELECT COUNT(*) FROM velrato_web.UserAccess WHERE UserNo=@u AND WebEnabled=1 AND AiEnabled=1", "@u", userNo)
+            Dim value As Object = VelratoStoreRepository.Scalar(c, Nothing, "SELECT COUNT(*) FROM sila_web.UserAccess WHERE UserNo=@u AND WebEnabled=1 AND AiEnabled=1", "@u", userNo)
             Return value IsNot Nothing AndAlso Convert.ToInt32(value, CultureInfo.InvariantCulture) = 1
         End Using
     End Function

@@ -455,7 +455,7 @@ RETURNS TABLE
 AS RETURN
 SELECT s.SessionID,s.UserNo,ISNULL(s.BranchID,0) BranchID
 FROM sila_web.Session s
-WHERE s.SessionID=TRY_CONVERT(uniqueidentifier,COALESCE(SESSION_CONTEXT(N'sila_web_session'),SESSION_CONTEXT(N'velrato_web_session')))
+WHERE s.SessionID=TRY_CONVERT(uniqueidentifier,SESSION_CONTEXT(N'sila_web_session'))
   AND s.RevokedUtc IS NULL AND s.ExpiresUtc>SYSUTCDATETIME();
 GO
 CREATE OR ALTER VIEW sila_web.v1_user_capabilities
