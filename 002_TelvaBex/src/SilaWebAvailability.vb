@@ -6,8 +6,9 @@ Public NotInheritable Class SilaWebAvailability
     End Sub
     Public Shared ReadOnly Property IsAvailable As Boolean
         Get
-            ' A null SystemTypeName becomes "", so the feature is unavailable.
-            Return String.Equals(Convert.ToString(SystemTypeName), "Sila", StringComparison.OrdinalIgnoreCase)
+            ' A null SystemTypeName becomes "", so the feature is unavailable. The system's name is
+            ' VelratoName, which the company choice sets.
+            Return String.Equals(Convert.ToString(SystemTypeName), Convert.ToString(VelratoName), StringComparison.OrdinalIgnoreCase)
         End Get
     End Property
     Public Shared Sub RequireAvailable()

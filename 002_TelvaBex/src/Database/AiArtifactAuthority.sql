@@ -8,3 +8,7 @@ IF COL_LENGTH(N'sila_web.PrintJob',N'AiSessionID') IS NULL ALTER TABLE sila_web.
 GO
 IF COL_LENGTH(N'sila_web.PrintJob',N'AiSourceKey') IS NULL ALTER TABLE sila_web.PrintJob ADD AiSourceKey nvarchar(200) NULL;
 GO
+IF COL_LENGTH(N'sila_web.PrintJob',N'AiRunID') IS NULL ALTER TABLE sila_web.PrintJob ADD AiRunID uniqueidentifier NULL;
+GO
+IF COL_LENGTH(N'sila_web.PrintJob',N'AiDefinitionHash') IS NULL ALTER TABLE sila_web.PrintJob ADD AiDefinitionHash varchar(64) NULL;
+GO

@@ -684,19 +684,32 @@ SELECT q.DocumentType SheetID,q.DocumentID,q.QaidID,q.DocumentNo,q.DocumentDate,
 FROM dbo.TblQaidNo q
 WHERE ISNULL(q.Del,0)<>1 AND ISNULL(q.DocumentWait,0)<>1 AND EXISTS(SELECT 1 FROM sila_web.v1_ctx());
 GO
-CREATE OR ALTER VIEW sila_web.v1_count_sessions
+-- Stock counts are set up by the desktop, so their views read the count tables only where they exist.
+IF OBJECT_ID(N'dbo.TblItemJardMemo',N'U') IS NOT NULL AND OBJECT_ID(N'dbo.TblItemJardMemoLine',N'U') IS NOT NULL
+EXEC(N'CREATE OR ALTER VIEW sila_web.v1_count_sessions
 AS
 SELECT m.SheetID,m.JardSessionID SessionID,m.DocumentNo,
        (SELECT MAX(l.CountDate) FROM dbo.TblItemJardMemoLine l WHERE l.SessionID=m.JardSessionID AND ISNULL(l.Del,0)<>1) DocumentDate,
        (SELECT COUNT(*) FROM dbo.TblItemJardMemoLine l WHERE l.SessionID=m.JardSessionID AND ISNULL(l.Del,0)<>1 AND ISNULL(l.JardDone,0)=1) CountedLines
 FROM dbo.TblItemJardMemo m
-WHERE ISNULL(m.Del,0)<>1 AND EXISTS(SELECT 1 FROM sila_web.v1_ctx());
+WHERE ISNULL(m.Del,0)<>1 AND EXISTS(SELECT 1 FROM sila_web.v1_ctx());');
+ELSE
+EXEC(N'CREATE OR ALTER VIEW sila_web.v1_count_sessions
+AS
+SELECT CONVERT(bigint,0) SheetID,CONVERT(bigint,0) SessionID,CONVERT(nvarchar(200),NULL) DocumentNo,CONVERT(date,NULL) DocumentDate,CONVERT(int,0) CountedLines
+WHERE 1=0;');
 GO
-CREATE OR ALTER VIEW sila_web.v1_count_lines
+IF OBJECT_ID(N'dbo.TblItemJardMemo',N'U') IS NOT NULL AND OBJECT_ID(N'dbo.TblItemJardMemoLine',N'U') IS NOT NULL
+EXEC(N'CREATE OR ALTER VIEW sila_web.v1_count_lines
 AS
 SELECT l.SessionID,l.JardSessionLineID LineID
 FROM dbo.TblItemJardMemoLine l
-WHERE ISNULL(l.Del,0)<>1 AND ISNULL(l.JardDone,0)=1 AND EXISTS(SELECT 1 FROM sila_web.v1_ctx());
+WHERE ISNULL(l.Del,0)<>1 AND ISNULL(l.JardDone,0)=1 AND EXISTS(SELECT 1 FROM sila_web.v1_ctx());');
+ELSE
+EXEC(N'CREATE OR ALTER VIEW sila_web.v1_count_lines
+AS
+SELECT CONVERT(bigint,0) SessionID,CONVERT(bigint,0) LineID
+WHERE 1=0;');
 GO
 -- Sales and returns by day for the web's sales summary (the same figures the desktop reads).
 CREATE OR ALTER FUNCTION sila_web.v1_fn_sales_summary(@From date,@To date)
