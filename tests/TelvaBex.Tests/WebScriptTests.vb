@@ -1,0 +1,55 @@
+Imports System.Data.SqlClient
+Imports System.Reflection
+Imports TelvaBex
+
+' The Sila Web schema (with its add-ons) and the document-classification scripts, run where the
+' program runs them, on a new company. They need the SQL Server replacement (stubs/SqlServer) and the
+' company template; until both are in the build they are skipped with that reason.
+Public Class WebScriptTests
+    Private Const NeedsServer As String = "needs the SQL Server replacement and the company template"
+
+    ' A new company as the program makes one, under the system for which Sila Web is on.
+    Private Shared Function NewCompany(name As String) As String
+        Dim server = "Data Source=127.0.0.1;User ID=sa;Password=Telva.Local1;Pooling=false;"
+        Using c As New SqlConnection(server & "Initial Catalog=master"), cmd As New SqlCommand("IF DB_ID(@n) IS NOT NULL EXEC(N'DROP DATABASE '+QUOTENAME(@n)); EXEC(N'CREATE DATABASE '+QUOTENAME(@n));", c)
+            cmd.Parameters.AddWithValue("@n", name)
+            c.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+        Dim cs = server & "Initial Catalog=" & name
+        SilaCompanyTemplate.CreateSchema(cs)
+        SilaCompanyTemplate.SeedModules(cs, "admin", "1")
+        Dim program = GetType(SilaWebRepository).Assembly.GetType("TelvaBex.TelvaBexModule")
+        program.GetField("SystemTypeName").SetValue(Nothing, program.GetField("VelratoName").GetValue(Nothing))
+        Return cs
+    End Function
+
+    <Fact(Skip:=NeedsServer)>
+    Public Sub WebUpgradeBuildsTheSchemaTheSyncCentreReads()
+        Dim cs = NewCompany("dbSilaWebTest")
+        Dim repo As New SilaWebRepository(cs, 0)
+        repo.Install()
+        Assert.Equal(SilaWebRepository.ScriptHash(SilaWebRepository.SchemaScript()), repo.InstalledContractHash())
+        ' The worker's and the sync centre's upkeep: an installed schema is brought to the contract again.
+        Assert.True(repo.ApplyContractUpdate())
+        Dim snapshot = New SilaWebSyncCenterService(cs, 0).LoadSnapshot(New SilaWebSyncFilter(), 7)
+        Assert.Equal("", snapshot.SchemaMessage)
+        Assert.Equal(1, snapshot.Worker.Rows.Count)
+        Assert.Equal(0, snapshot.Requests.Rows.Count)
+    End Sub
+
+    <Fact(Skip:=NeedsServer)>
+    Public Sub SignInWithLabelsInstallsTheClassificationScripts()
+        Dim cs = NewCompany("dbClassificationTest")
+        Call New SilaWebRepository(cs, 0).Install()
+        Dim engine = GetType(SilaWebRepository).Assembly.GetType("TelvaBex.SilaDocumentClassificationEngine")
+        Dim reason = engine.GetMethod("TryEngage", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, {cs})
+        Assert.True(reason Is Nothing, CStr(reason) & " " & Convert.ToString(engine.GetProperty("LastFailure", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing)))
+        ' The next sign-in finds the installed contract current and runs nothing again.
+        GetType(SilaWebRepository).Assembly.GetType("TelvaBex.SilaDocumentClassificationSchema").GetMethod("EnsureInstalled", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, {cs})
+        Using c As New SqlConnection(cs), cmd As New SqlCommand("SELECT CASE WHEN OBJECT_ID(N'dbo.fnSilaDocumentClassificationAllowed',N'IF') IS NOT NULL AND OBJECT_ID(N'sila_web.SilaRefreshClassificationSessions',N'P') IS NOT NULL THEN 1 ELSE 0 END", c)
+            c.Open()
+            Assert.Equal(1, CInt(cmd.ExecuteScalar()))
+        End Using
+    End Sub
+End Class
