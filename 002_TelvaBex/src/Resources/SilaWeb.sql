@@ -96,7 +96,7 @@ CREATE TABLE sila_web.Request(
     ErrorStack nvarchar(max) NULL,
     SheetID bigint NULL,
     DocumentID bigint NULL,
-    DocumentNo nvarchar(50) NULL,
+    DocumentNo nvarchar(200) NULL,
     QaidID bigint NULL,
     ResultCode varchar(60) NULL,
     ResultJson nvarchar(max) NULL,
@@ -120,8 +120,8 @@ CREATE TABLE sila_web.WorkerLease(
     Token uniqueidentifier NULL,
     UntilUtc datetime2(3) NULL,
     Machine nvarchar(128) NULL,
-    ProcessKind varchar(20) NULL,
-    LastState nvarchar(200) NULL,
+    ProcessKind varchar(10) NULL,
+    LastState nvarchar(300) NULL,
     LastCycleUtc datetime2(0) NULL);
 GO
 IF NOT EXISTS(SELECT 1 FROM sila_web.WorkerLease WHERE Id=1) INSERT sila_web.WorkerLease(Id) VALUES(1);
@@ -282,7 +282,6 @@ CREATE TABLE sila_web.PrintTicket(
     Printer nvarchar(200) NULL,
     Role varchar(20) NULL,
     Pages int NULL,
-    Rows int NULL,
     Pdf varbinary(max) NULL,
     CONSTRAINT PK_SilaWebPrintTicket PRIMARY KEY(JobID,TicketNo));
 GO
@@ -316,7 +315,7 @@ CREATE TABLE sila_web.ShareLink(
     TotalDebit decimal(18,3) NULL,
     TotalCredit decimal(18,3) NULL,
     ClosingBalance decimal(18,3) NULL,
-    DocumentNo nvarchar(50) NULL,
+    DocumentNo nvarchar(200) NULL,
     DocumentDate date NULL,
     Total decimal(18,3) NULL,
     Discount decimal(18,3) NULL,
@@ -351,7 +350,7 @@ IF OBJECT_ID(N'sila_web.ArchiveUploadToken',N'U') IS NULL
 CREATE TABLE sila_web.ArchiveUploadToken(
     TokenHash varbinary(32) NOT NULL CONSTRAINT PK_SilaWebArchiveUploadToken PRIMARY KEY,
     UserNo bigint NOT NULL,
-    DocumentType nvarchar(60) NOT NULL,
+    DocumentType bigint NOT NULL,
     DocumentID bigint NOT NULL,
     SourceKey nvarchar(100) NULL,
     Title nvarchar(200) NULL,
@@ -446,6 +445,8 @@ CREATE TABLE sila_web.ReportCatalog(
     Params nvarchar(max) NULL,
     Source nvarchar(max) NULL,
     Columns nvarchar(max) NULL,
+    DesktopForm nvarchar(100) NULL,
+    Orientation varchar(10) NULL,
     SortOrder int NOT NULL CONSTRAINT DF_SilaWebReportCatalog_Sort DEFAULT 0,
     Enabled bit NOT NULL CONSTRAINT DF_SilaWebReportCatalog_Enabled DEFAULT 1);
 GO
@@ -463,9 +464,11 @@ AS
 SELECT c.PermissionKey CapabilityKey,c.Allowed
 FROM sila_web.UserCapability c JOIN sila_web.v1_ctx() x ON x.UserNo=c.UserNo;
 GO
+-- The reports the web offers; cost-only columns stay hidden (no capability grants cost here).
 CREATE OR ALTER VIEW sila_web.v1_report_catalog
 AS
-SELECT ReportKey,GroupKey,Title,Params,Source,SortOrder
+SELECT ReportKey,GroupKey,Title,Params,Source,Columns,DesktopForm,Orientation,SortOrder,
+       CONVERT(bit,0) CanSeeCost
 FROM sila_web.ReportCatalog WHERE Enabled=1;
 GO
 CREATE OR ALTER FUNCTION sila_web.v1_core_dimension_context(@SessionID uniqueidentifier)
