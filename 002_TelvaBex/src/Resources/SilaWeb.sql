@@ -474,10 +474,13 @@ GO
 CREATE OR ALTER FUNCTION sila_web.v1_core_dimension_context(@SessionID uniqueidentifier)
 RETURNS TABLE
 AS RETURN
-SELECT CONVERT(bit,CASE WHEN ISNULL(s.BranchID,0)>0 THEN 1 ELSE 0 END) BranchesOn,
-       CONVERT(bigint,ISNULL(s.BranchID,0)) CurrentBranchID,CONVERT(nvarchar(200),N'') CurrentBranchName,
-       CONVERT(bigint,0) MainBranchID,CONVERT(bit,0) ProjectsOn,CONVERT(bit,0) ProjectRequired
+SELECT CONVERT(bit,ISNULL(p.UseBranches,0)) BranchesOn,
+       CONVERT(bigint,CASE WHEN ISNULL(p.UseBranches,0)=0 THEN 0 ELSE ISNULL(s.BranchID,0) END) CurrentBranchID,
+       CONVERT(nvarchar(200),ISNULL((SELECT TOP(1) b.BranchName FROM dbo.TblBranch b WHERE b.BranchID=s.BranchID),N'')) CurrentBranchName,
+       CONVERT(bigint,ISNULL((SELECT TOP(1) b.BranchID FROM dbo.TblBranch b WHERE b.IsMainBranch=1 AND ISNULL(b.Del,0)=0 ORDER BY b.BranchID),0)) MainBranchID,
+       CONVERT(bit,ISNULL(p.UseProjects,0)) ProjectsOn,CONVERT(bit,0) ProjectRequired
 FROM sila_web.Session s
+OUTER APPLY(SELECT TOP(1) g.UseBranches,g.UseProjects FROM dbo.TblProgSetting g WHERE ISNULL(g.ProgGroupNo,0)=0 ORDER BY g.IDNumber) p
 WHERE s.SessionID=@SessionID AND s.RevokedUtc IS NULL AND s.ExpiresUtc>SYSUTCDATETIME();
 GO
 CREATE OR ALTER FUNCTION sila_web.v1_desktop_admin_dimension_context(@SessionID uniqueidentifier)
@@ -487,17 +490,27 @@ SELECT d.BranchesOn,d.CurrentBranchID,d.CurrentBranchName,d.MainBranchID,d.Proje
 FROM sila_web.v1_core_dimension_context(@SessionID) d
 JOIN sila_web.Session s ON s.SessionID=@SessionID AND s.Origin='desktop';
 GO
+-- The branches a session may work in: its own, and the user's allowed branches (a user with
+-- none listed works in all).
 CREATE OR ALTER FUNCTION sila_web.v1_core_work_branches(@SessionID uniqueidentifier)
 RETURNS TABLE
 AS RETURN
-SELECT CONVERT(bigint,s.BranchID) BranchID,CONVERT(bit,0) AllBranches
-FROM sila_web.Session s
-WHERE s.SessionID=@SessionID AND ISNULL(s.BranchID,0)>0;
+SELECT CONVERT(bigint,u.BranchID) BranchID,CONVERT(bit,0) AllBranches
+FROM sila_web.Session s JOIN dbo.TblUserBranch u ON u.UserNo=s.UserNo AND ISNULL(u.Del,0)=0
+WHERE s.SessionID=@SessionID
+UNION
+SELECT CONVERT(bigint,s.BranchID),CONVERT(bit,0) FROM sila_web.Session s WHERE s.SessionID=@SessionID AND ISNULL(s.BranchID,0)>0
+UNION
+SELECT CONVERT(bigint,0),CONVERT(bit,1) FROM sila_web.Session s
+WHERE s.SessionID=@SessionID AND NOT EXISTS(SELECT 1 FROM dbo.TblUserBranch u WHERE u.UserNo=s.UserNo AND ISNULL(u.Del,0)=0);
 GO
 CREATE OR ALTER FUNCTION sila_web.v1_core_allowed_branches(@SessionID uniqueidentifier)
 RETURNS TABLE
 AS RETURN
-SELECT BranchID FROM sila_web.v1_core_work_branches(@SessionID);
+SELECT w.BranchID FROM sila_web.v1_core_work_branches(@SessionID) w WHERE w.AllBranches=0
+UNION
+SELECT CONVERT(bigint,b.BranchID) FROM dbo.TblBranch b
+WHERE ISNULL(b.Del,0)=0 AND EXISTS(SELECT 1 FROM sila_web.v1_core_work_branches(@SessionID) w WHERE w.AllBranches=1);
 GO
 -- The sync centre's list: every request with the user's name and how its document stands.
 CREATE OR ALTER VIEW sila_web.v1_admin_requests
