@@ -1,5 +1,8 @@
 -- Document secrecy levels (0 ordinary, 1 restricted, 2 confidential, 3 top secret): the switch,
 -- the level column of each document family, and the signed-in sessions with their clearance.
+-- The row filter (DocumentClassificationSecurity.sql) is made again after the functions it calls.
+IF OBJECT_ID(N'dbo.SilaDocumentClassificationPolicy',N'SP') IS NOT NULL DROP SECURITY POLICY dbo.SilaDocumentClassificationPolicy;
+GO
 IF COL_LENGTH(N'dbo.TblProgSetting',N'DocumentClassificationEnabled') IS NULL ALTER TABLE dbo.TblProgSetting ADD DocumentClassificationEnabled bit NULL;
 GO
 IF OBJECT_ID(N'dbo.TblFatora',N'U') IS NOT NULL AND COL_LENGTH(N'dbo.TblFatora',N'DocumentClassification') IS NULL ALTER TABLE dbo.TblFatora ADD DocumentClassification tinyint NULL;
@@ -24,18 +27,21 @@ CREATE TABLE dbo.TblDocumentClassificationSession(
     SaveDate datetime NULL,
     SaveTime nvarchar(8) NULL);
 GO
--- The clearance of the connection's session; a connection bound to no session is unrestricted.
+-- The clearance of the connection's session. A connection bound to no session is unrestricted;
+-- one bound to a session that has expired, been dropped or been invalidated sees ordinary
+-- documents only.
 CREATE OR ALTER FUNCTION dbo.fnSilaClassifiedMaxLevel()
 RETURNS tinyint
 AS
 BEGIN
+    DECLARE @session uniqueidentifier=COALESCE(TRY_CONVERT(uniqueidentifier,SESSION_CONTEXT(N'sila_privacy_session')),
+                                               TRY_CONVERT(uniqueidentifier,SESSION_CONTEXT(N'sila_web_session')),
+                                               TRY_CONVERT(uniqueidentifier,RIGHT(APP_NAME(),36)));
+    IF @session IS NULL RETURN 3;
     DECLARE @level tinyint;
     SELECT @level=s.MaxLevel FROM dbo.TblDocumentClassificationSession s
-    WHERE s.SessionID=COALESCE(TRY_CONVERT(uniqueidentifier,SESSION_CONTEXT(N'sila_privacy_session')),
-                               TRY_CONVERT(uniqueidentifier,SESSION_CONTEXT(N'sila_web_session')),
-                               TRY_CONVERT(uniqueidentifier,RIGHT(APP_NAME(),36)))
-      AND s.Del=0 AND s.ExpiresUtc>SYSUTCDATETIME();
-    RETURN ISNULL(@level,3);
+    WHERE s.SessionID=@session AND s.Del=0 AND s.PermissionGeneration<>N'INVALID' AND s.ExpiresUtc>SYSUTCDATETIME();
+    RETURN ISNULL(@level,0);
 END
 GO
 CREATE OR ALTER FUNCTION dbo.fnSilaDocumentClassificationAllowed(@Level tinyint)

@@ -11,3 +11,10 @@ CREATE TABLE dbo.TblDocumentClassificationSnapshotState(
 GO
 IF NOT EXISTS(SELECT 1 FROM dbo.TblDocumentClassificationSnapshotState WHERE Id=1) INSERT dbo.TblDocumentClassificationSnapshotState(Id) VALUES(1);
 GO
+-- Journal entries and invoices above the connection's clearance are filtered out of every read
+-- (the captured reports check that this filter is on).
+CREATE SECURITY POLICY dbo.SilaDocumentClassificationPolicy
+ADD FILTER PREDICATE dbo.fnSilaDocumentClassificationAllowed(DocumentClassification) ON dbo.TblQaidNo,
+ADD FILTER PREDICATE dbo.fnSilaDocumentClassificationAllowed(DocumentClassification) ON dbo.TblFatora
+WITH (STATE = ON, SCHEMABINDING = OFF);
+GO

@@ -416,13 +416,17 @@ CREATE TABLE sila_web.AssistantAttachment(
 GO
 IF OBJECT_ID(N'sila_web.FeatureLicense',N'U') IS NULL
 CREATE TABLE sila_web.FeatureLicense(
-    Feature varchar(30) NOT NULL CONSTRAINT PK_SilaWebFeatureLicense PRIMARY KEY,
-    Available bit NOT NULL CONSTRAINT DF_SilaWebFeatureLicense_Available DEFAULT 0);
+    Feature varchar(30) NOT NULL CONSTRAINT PK_SilaWebFeatureLicense PRIMARY KEY
+        CONSTRAINT CK_SilaWebFeatureLicense_Feature CHECK(Feature IN('costcenters','currency','serials','expiry')),
+    Available bit NOT NULL CONSTRAINT DF_SilaWebFeatureLicense_Available DEFAULT 0,
+    CheckedUtc datetime2(0) NULL);
 GO
 IF OBJECT_ID(N'sila_web.ModuleLicense',N'U') IS NULL
 CREATE TABLE sila_web.ModuleLicense(
-    Scope varchar(30) NOT NULL CONSTRAINT PK_SilaWebModuleLicense PRIMARY KEY,
-    Available bit NOT NULL CONSTRAINT DF_SilaWebModuleLicense_Available DEFAULT 0);
+    Scope varchar(30) NOT NULL CONSTRAINT PK_SilaWebModuleLicense PRIMARY KEY
+        CONSTRAINT CK_SilaWebModuleLicense_Scope CHECK(Scope IN('payroll','fixedassets','workorders','rooms','branches','projects')),
+    Available bit NOT NULL CONSTRAINT DF_SilaWebModuleLicense_Available DEFAULT 0,
+    CheckedUtc datetime2(0) NULL);
 GO
 IF OBJECT_ID(N'sila_web.UserCapability',N'U') IS NULL
 CREATE TABLE sila_web.UserCapability(
@@ -435,7 +439,7 @@ IF OBJECT_ID(N'sila_web.UserCapabilitySync',N'U') IS NULL
 CREATE TABLE sila_web.UserCapabilitySync(
     UserNo bigint NOT NULL CONSTRAINT PK_SilaWebUserCapabilitySync PRIMARY KEY,
     Hash varbinary(32) NULL,
-    SyncedUtc datetime2(0) NOT NULL CONSTRAINT DF_SilaWebUserCapabilitySync_At DEFAULT SYSUTCDATETIME());
+    CheckedUtc datetime2(0) NULL);
 GO
 IF OBJECT_ID(N'sila_web.ReportCatalog',N'U') IS NULL
 CREATE TABLE sila_web.ReportCatalog(
