@@ -516,19 +516,25 @@ UNION
 SELECT CONVERT(bigint,b.BranchID) FROM dbo.TblBranch b
 WHERE ISNULL(b.Del,0)=0 AND EXISTS(SELECT 1 FROM sila_web.v1_core_work_branches(@SessionID) w WHERE w.AllBranches=1);
 GO
--- The sync centre's list: every request with the user's name and how its document stands.
+-- The sync centre's list: every request with the user's name and how its document stands
+-- (the desktop may have posted, kept waiting or deleted it since).
 CREATE OR ALTER VIEW sila_web.v1_admin_requests
 AS
 SELECT r.RequestID,r.UserNo,CONVERT(nvarchar(200),u.UserName) UserName,r.Kind,r.State,r.Attempts,r.NextAttemptUtc,
        r.ReceivedUtc,r.ProcessedUtc,r.CapturedUtc,r.ErrorCode,r.ErrorField,r.ErrorMessage,r.SheetID,r.DocumentID,
        r.DocumentNo,r.ResultCode,r.OfflineDevice,r.OfflineRef,r.ReplacesRequestID,r.SupersededBy,r.LastActor,
-       CONVERT(varchar(20),CASE WHEN r.State<>'awaiting_approval' OR ISNULL(r.DocumentID,0)=0 THEN 'none'
-            WHEN EXISTS(SELECT 1 FROM dbo.TblFatora f WHERE f.FatoraID=r.DocumentID AND f.DocumentType=r.SheetID AND ISNULL(f.DocumentWait,0)=0 AND ISNULL(f.Del,0)=0)
-              OR EXISTS(SELECT 1 FROM dbo.TblEsal e WHERE e.EsalID=r.DocumentID AND e.DocumentType=r.SheetID AND ISNULL(e.DocumentWait,0)=0 AND ISNULL(e.Del,0)=0) THEN 'posted'
-            ELSE 'waiting' END) DocumentState,
+       CONVERT(varchar(10),CASE WHEN ISNULL(r.DocumentID,0)=0 THEN '' WHEN d.Del IS NULL THEN 'missing'
+            WHEN d.Del=1 THEN 'deleted' WHEN d.Waiting=1 THEN 'waiting' ELSE 'posted' END) DocumentState,
        CONVERT(bit,CASE WHEN r.ErrorStack IS NULL THEN 0 ELSE 1 END) HasStack,
        r.Origin,r.ResultJson ReviewJson
-FROM sila_web.Request r LEFT JOIN dbo.TblUser u ON u.UserNo=r.UserNo;
+FROM sila_web.Request r
+LEFT JOIN dbo.TblUser u ON u.UserNo=r.UserNo
+OUTER APPLY(SELECT TOP(1) x.Waiting,x.Del FROM(
+    SELECT 1 Rank,CONVERT(int,ISNULL(f.DocumentWait,0)) Waiting,CONVERT(int,ISNULL(f.Del,0)) Del FROM dbo.TblFatora f WHERE f.FatoraID=r.DocumentID AND f.DocumentType=r.SheetID
+    UNION ALL SELECT 2,CONVERT(int,ISNULL(e.DocumentWait,0)),CONVERT(int,ISNULL(e.Del,0)) FROM dbo.TblEsal e WHERE e.EsalID=r.DocumentID AND e.DocumentType=r.SheetID
+    UNION ALL SELECT 3,CONVERT(int,ISNULL(t.DocumentWait,0)),CONVERT(int,ISNULL(t.Del,0)) FROM dbo.TblFinancialTxn t WHERE t.FinancialTxnID=r.DocumentID AND t.DocumentType=r.SheetID
+    UNION ALL SELECT 4,CONVERT(int,ISNULL(q.DocumentWait,0)),CONVERT(int,ISNULL(q.Del,0)) FROM dbo.TblQaidNo q WHERE q.DocumentID=r.DocumentID AND q.DocumentType=r.SheetID) x
+    ORDER BY x.Rank) d;
 GO
 CREATE OR ALTER PROCEDURE sila_web.v1_desktop_device_stop
     @DeviceKey uniqueidentifier,@Stop bit,@Actor bigint
