@@ -1,5 +1,8 @@
 Imports System.Data.SqlClient
 
+' The service's support agent polls and completes its commands through this channel.
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("TelvaBex.Service")>
+
 ''' <summary>
 ''' The support command endpoint of the support database (cw schema, like the diagnostics and
 ''' update endpoints): a device asks for its pending commands and reports how each one ended. It

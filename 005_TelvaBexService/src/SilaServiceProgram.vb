@@ -45,9 +45,11 @@ Public NotInheritable Class SilaServiceProgram
         End If
 
         supervisor.Start()
+        ZaldaTorAgentHost.Start(installRoot)
         Console.WriteLine("SILA_SERVICE_CONSOLE_RUNNING (Enter to stop)")
         ' Blocks until Enter is pressed.
         Console.ReadLine()
+        ZaldaTorAgentHost.Stop()
         supervisor.Stop()
         Return 0
     End Function
@@ -105,8 +107,12 @@ Friend NotInheritable Class SilaServiceHost
     End Sub
 
     Protected Overrides Sub OnStop()
-        ' Asks the service control manager for 60 more seconds to finish stopping.
-        RequestAdditionalTime(60000)
+        ' Asks the service control manager for 60 more seconds to finish stopping; mono-service has
+        ' no such request (Mono's ServiceBase throws NotImplementedException), so it stops as it is.
+        Try
+            RequestAdditionalTime(60000)
+        Catch ex As NotImplementedException
+        End Try
         ZaldaTorAgentHost.Stop()
         If _supervisor IsNot Nothing Then
             _supervisor.Stop()
