@@ -78,9 +78,9 @@ Public NotInheritable Class ZaldaTorProblemBundle
         ' A Nothing files sequence exports a package with no attachments.
         For Each item In If(files, Enumerable.Empty(Of KeyValuePair(Of String, Byte())))
             index += 1
-            ' At most 60 attachments, which is why a three-digit index is enough for the entry
-            ' prefix.
-            If index > 60 Then Throw New IO.InvalidDataException(
+            ' At most 60 attachments (the bundle policy's limit), which is why a three-digit index
+            ' is enough for the entry prefix.
+            If index > SupportProblemBundlePolicy.MaximumProblemFiles Then Throw New IO.InvalidDataException(
                 "تتجاوز مرفقات المشكلة العدد المسموح به للحزمة الواحدة.")
             Dim name = SupportAttachmentPolicy.SanitizeDownloadFileName(item.Key).
                 Normalize(System.Text.NormalizationForm.FormC)

@@ -8,7 +8,7 @@ Imports System.Text.RegularExpressions
 
 Public NotInheritable Class SupportProblemBundlePolicy
     Public Const FormatName As String = "zaldator-problem-v1"
-    Public Const MaximumProblemFiles As Integer = 40
+    Public Const MaximumProblemFiles As Integer = 60
     Public Const MaximumManifestBytes As Integer = 131072
 
     Private Sub New()

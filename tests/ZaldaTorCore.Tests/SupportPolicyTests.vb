@@ -1,3 +1,5 @@
+Imports System.IO
+Imports System.IO.Compression
 Imports System.Text
 Imports ZaldaTor.Core
 
@@ -48,4 +50,30 @@ Public Class SupportPolicyTests
         Assert.Equal(SupportConversationSide.Left, SupportConversationPerspectiveMapper.Resolve(New SupportConversationItem With {.ActorType = SupportActorType.Technician}, customer).Side)
         Assert.False(SupportConversationPerspectiveMapper.Resolve(New SupportConversationItem With {.Kind = SupportConversationKind.InternalNote}, customer).IsVisible)
     End Sub
+    <Fact>
+    Public Sub ProblemBundleHoldsAsManyFilesAsTheProgramExports()
+        Assert.True(SupportProblemBundlePolicy.Validate(ProblemBundle(60)).IsValid)
+        Assert.False(SupportProblemBundlePolicy.Validate(ProblemBundle(61)).IsValid)
+    End Sub
+
+    Private Shared Function ProblemBundle(count As Integer) As Byte()
+        Dim content = Encoding.ASCII.GetBytes("ok")
+        Dim paths = Enumerable.Range(1, count).Select(Function(i) "attachments/" & i.ToString("000") & "-f.txt").ToList()
+        Dim manifest = "{""format"":""zaldator-problem-v1"",""issue_id"":""" & Guid.NewGuid().ToString("N") & """,""created_utc"":""2026-01-01T00:00:00Z""," &
+            """client"":{""name"":""C"",""contact"":"""",""requested_by"":""""},""product"":{""name"":"""",""version"":""""}," &
+            """problem"":{""subject"":"""",""description"":"""",""diagnostic_reference"":""""},""files"":[" &
+            String.Join(",", paths.Select(Function(p) "{""path"":""" & p & """,""original_name"":""f.txt"",""bytes"":2,""sha256"":""" &
+                                                       SupportAttachmentPolicy.ComputeSha256Hex(content) & """}")) & "]}"
+        Using buffer As New MemoryStream()
+            Using archive As New ZipArchive(buffer, ZipArchiveMode.Create, True)
+                For Each entry In paths.Prepend("problem.json")
+                    Dim bytes = If(entry = "problem.json", Encoding.UTF8.GetBytes(manifest), content)
+                    Using stream = archive.CreateEntry(entry).Open()
+                        stream.Write(bytes, 0, bytes.Length)
+                    End Using
+                Next
+            End Using
+            Return buffer.ToArray()
+        End Using
+    End Function
 End Class
