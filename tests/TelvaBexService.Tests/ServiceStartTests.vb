@@ -1,6 +1,7 @@
 Imports System.IO
 Imports TelvaBex.Service
 
+<Collection("Service root")>
 Public Class ServiceStartTests
     <Fact>
     Public Sub MainRefusesAnInstallRootWithoutTheProgram()
