@@ -13,8 +13,8 @@ Imports System.Threading
 ''' </summary>
 Friend NotInheritable Class ZaldaTorAgentHost
 
-    Public Const ConnectionSetting As String = "SupportCommandConnection"
-    Friend Shared PollEvery As TimeSpan = TimeSpan.FromSeconds(60)
+    Private Const ConnectionSetting As String = "SupportCommandConnection"
+    Private Shared ReadOnly PollEvery As TimeSpan = TimeSpan.FromSeconds(60)
     Private Const MaximumCommands As Integer = 5
 
     Private Shared _installRoot As String
