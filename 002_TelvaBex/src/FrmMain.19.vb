@@ -329,8 +329,14 @@ Partial Public Class FrmMain
         CheackConnectionTimer.Enabled = False
         CheckSessionTimer.Enabled = False
         AutoBackUpTimer.Enabled = enabled
+        ' The alerts are read every 5 minutes (300000 ms), the ad and the permission update are
+        ' checked every half hour.
+        WarningTimer.Interval = 300000
+        Timer_CheckAd.Interval = 1800000
+        Timer_CheckPermissionUpdate.Interval = 1800000
         WarningTimer.Enabled = enabled
         Timer_CheckAd.Enabled = enabled
+        Timer_CheckPermissionUpdate.Enabled = enabled
         If Not enabled AndAlso SystemAlertsRefreshTimer IsNot Nothing Then SystemAlertsRefreshTimer.Stop()
         If Not enabled Then
             ' A lost company link uses the asynchronous stop path.

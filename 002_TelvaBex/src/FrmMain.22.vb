@@ -554,4 +554,66 @@ Partial Public Class FrmMain
         End Try
     End Sub
 
+    ''' <summary>The alerts behind the warning and notification buttons are read again.</summary>
+    Private Sub WarningTimer_Tick(sender As Object, e As EventArgs) Handles WarningTimer.Tick
+        RefreshSystemAlertsBadgeAsync()
+    End Sub
+
+    Private Sub Timer_CheckPermissionUpdate_Tick(sender As Object, e As EventArgs) Handles Timer_CheckPermissionUpdate.Tick
+        If Not Background_checkPermissionUpdate.IsBusy Then Background_checkPermissionUpdate.RunWorkerAsync()
+    End Sub
+
+    Private Sub Background_checkPermissionUpdate_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles Background_checkPermissionUpdate.DoWork
+        e.Result = SilaActivationRuntime.CheckPermissionUpdate()
+    End Sub
+
+    ''' <summary>Modules changed on the activation server reach the open session's ribbon and workspace as at sign-in.</summary>
+    Private Sub Background_checkPermissionUpdate_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles Background_checkPermissionUpdate.RunWorkerCompleted
+        Dim result = If(e.Error Is Nothing, TryCast(e.Result, SilaLicenseRefreshResult), Nothing)
+        If result IsNot Nothing AndAlso result.ModuleChanged AndAlso Not IsDisposed Then SetUserRole(CLng(OBJ.ToDec(User)))
+    End Sub
+
+    Private _adShownOn As Date
+    Private _adShownCount As Integer
+
+    Private Sub Timer_CheckAd_Tick(sender As Object, e As EventArgs) Handles Timer_CheckAd.Tick
+        If Not BackgroundWorker_AdManager.IsBusy Then BackgroundWorker_AdManager.RunWorkerAsync()
+    End Sub
+
+    ''' <summary>
+    ''' The online server's active ad, kept on this device (the kept one goes when the server has
+    ''' none); where the server can't be reached, the ad kept before.
+    ''' </summary>
+    Private Sub BackgroundWorker_AdManager_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker_AdManager.DoWork
+        If DorteNex.Sec_Ref.OnlineServerConn?.State = ConnectionState.Open OrElse DorteNex.Sec_Ref.Openserver(ServerConnectionString) Then
+            Dim ad = AdRepository.GetActiveAd()
+            If ad Is Nothing Then AdStorageHelper.DeleteCachedAd() Else AdStorageHelper.SaveAdToLocal(ad)
+            e.Result = ad
+        Else
+            e.Result = AdStorageHelper.LoadAdFromLocal()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' An active ad is shown from its StartDay to its EndDay (without one, for ActiveDays days), at
+    ''' most ShowPerDay times a day: "image ads" (with their picture) in the image window, the
+    ''' others as a notification.
+    ''' </summary>
+    Private Sub BackgroundWorker_AdManager_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker_AdManager.RunWorkerCompleted
+        Dim ad = If(e.Error Is Nothing, TryCast(e.Result, AdInfo), Nothing)
+        If ad Is Nothing OrElse Not ad.Active OrElse IsDisposed Then Return
+        Dim lastDay As Date = If(ad.EndDay, If(ad.StartDay.HasValue AndAlso ad.ActiveDays > 0, ad.StartDay.Value.AddDays(ad.ActiveDays - 1), Date.MaxValue))
+        If ad.StartDay.GetValueOrDefault().Date > Today OrElse lastDay.Date < Today Then Return
+        If _adShownOn <> Today Then _adShownCount = 0
+        _adShownOn = Today
+        Dim isImage = String.Equals(ad.AdType, "image ads", StringComparison.OrdinalIgnoreCase)
+        If _adShownCount >= ad.ShowPerDay OrElse (isImage AndAlso ad.AdImage Is Nothing) Then Return
+        _adShownCount += 1
+        If isImage Then
+            Call New frmAdImage(ad).Show()
+        Else
+            Call New frmAdNotification(ad).Show()
+        End If
+    End Sub
+
 End Class

@@ -562,6 +562,32 @@ END CATCH;",
     End Function
 
     ''' <summary>
+    ''' On the legacy route, reads this code's PermissionUpdated on the activation server: 0 means
+    ''' the server changed its permissions since this device last took them, so the licence is
+    ''' refreshed online and, when that succeeded, the update is marked handled. Nothing when no
+    ''' update waits or the server can't be read; otherwise the refresh result (ModuleChanged says
+    ''' whether the modules changed).
+    ''' </summary>
+    Public Function CheckPermissionUpdate() As SilaLicenseRefreshResult
+        Dim code = If(GlobalVariables.ActivationKeyCode, String.Empty).Trim()
+        If Not CanUseLegacy() OrElse code = "" OrElse IsActivationResetPending Then Return Nothing
+        Dim device = GetCurrentDeviceFingerprint()
+        Dim app = Convert.ToString(My.Settings.ApplicationName_).Trim()
+        Dim handled As Boolean
+        Try
+            Dim row = LoadServerLicenseRow(code, device, app)
+            If row Is Nothing OrElse Not TryReadBoolean(row("PermissionUpdated"), handled) OrElse handled Then Return Nothing
+        Catch
+            Return Nothing
+        End Try
+        Dim result = TryRefreshLicenseOnline(SilaLicenseRefreshMode.Manual)
+        If result.Status = SilaLicenseRefreshStatus.Success OrElse result.Status = SilaLicenseRefreshStatus.Unchanged Then
+            MarkPermissionUpdateHandled(code, device, app)
+        End If
+        Return result
+    End Function
+
+    ''' <summary>
     ''' This is best effort: every error is swallowed, and only rows matching all three values are
     ''' marked.
     ''' </summary>
