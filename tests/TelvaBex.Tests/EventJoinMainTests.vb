@@ -29,7 +29,7 @@ Public Class EventJoinMainTests
     End Function
 
     <Fact>
-    Public Sub AdCheckShowsTheCachedAdInItsWindowWhereTheServerCantBeReached()
+    Public Sub AdCheckShowsTheCachedAdInItsWindowWhereTheServerCantBeReachedOnceADayAsItAsks()
         AdStorageHelper.SaveAdToLocal(New AdInfo With {.AdID = 7, .AdType = "notification", .AdText = "عرض اليوم", .AdUrl = "", .Active = True, .ShowPerDay = 1, .StartDay = Date.Today})
         Try
             Using main As New FrmMain()
@@ -37,6 +37,8 @@ Public Class EventJoinMainTests
                 Dim shown = Application.OpenForms.OfType(Of frmAdNotification)().Single()
                 Assert.Equal("عرض اليوم", shown.Controls.Find("lblAdText", True).Single().Text)
                 shown.Dispose()
+                TickAndComplete(main, "Timer_CheckAd", "BackgroundWorker_AdManager")
+                Assert.Empty(Application.OpenForms.OfType(Of frmAdNotification)())
             End Using
         Finally
             AdStorageHelper.DeleteCachedAd()
