@@ -1,0 +1,211 @@
+// Part of the SQL Server stand-in (see Program.cs): T-SQL queries (SELECT, FROM, joins, APPLY, CTEs) -> PostgreSQL.
+using Microsoft.SqlServer.TransactSql.ScriptDom;
+
+namespace SqlServerStandIn.Translation
+{
+    sealed partial class Gen
+    {
+        string Ctes(WithCtesAndXmlNamespaces w)
+        {
+            if (w == null || w.CommonTableExpressions.Count == 0) return "";
+            return "WITH RECURSIVE " + string.Join(", ", w.CommonTableExpressions.Select(c =>
+                Q(c.ExpressionName.Value) + (c.Columns.Count > 0 ? " (" + string.Join(", ", c.Columns.Select(i => Q(i.Value))) + ")" : "")
+                + " AS (" + Query(c.QueryExpression) + ")")) + " ";
+        }
+
+        /// <summary>The leftmost query specification: its select list names the result columns.</summary>
+        static QuerySpecification First(QueryExpression q) => q switch
+        {
+            QuerySpecification s => s,
+            BinaryQueryExpression b => First(b.FirstQueryExpression),
+            QueryParenthesisExpression p => First(p.QueryExpression),
+            _ => null
+        };
+
+        /// <summary>The result column names as the statement gives them; null where a * leaves them to the table.</summary>
+        static List<string> NamesOf(IEnumerable<SelectElement> elements)
+        {
+            var names = new List<string>();
+            foreach (var e in elements)
+            {
+                switch (e)
+                {
+                    case SelectScalarExpression s:
+                        if (s.ColumnName != null) names.Add(s.ColumnName.Value);
+                        else if (s.Expression is ColumnReferenceExpression c && c.ColumnType == ColumnType.Regular)
+                            names.Add(c.MultiPartIdentifier.Identifiers.Last().Value);
+                        else names.Add("");
+                        break;
+                    default: return null;
+                }
+            }
+            return names;
+        }
+
+        public string Query(QueryExpression q)
+        {
+            string body;
+            switch (q)
+            {
+                case QuerySpecification s: body = Spec(s); break;
+                case BinaryQueryExpression b:
+                    var op = b.BinaryQueryExpressionType switch
+                    {
+                        BinaryQueryExpressionType.Union => " UNION ",
+                        BinaryQueryExpressionType.Except => " EXCEPT ",
+                        _ => " INTERSECT "
+                    };
+                    body = Query(b.FirstQueryExpression) + op + (b.All ? "ALL " : "") + Query(b.SecondQueryExpression);
+                    break;
+                case QueryParenthesisExpression p: body = "(" + Query(p.QueryExpression) + ")"; break;
+                default: throw Unsupported(q);
+            }
+            if (q is QuerySpecification spec && spec.ForClause is XmlForClause) return body;
+            return body + OrderAndLimit(q);
+        }
+
+        string OrderAndLimit(QueryExpression q)
+        {
+            var sb = "";
+            var top = (q as QuerySpecification)?.TopRowFilter;
+            if (q.OrderByClause != null) sb += " " + OrderBy(q.OrderByClause);
+            if (q.OffsetClause != null)
+            {
+                sb += " OFFSET " + Expr(q.OffsetClause.OffsetExpression);
+                if (q.OffsetClause.FetchExpression != null) sb += " LIMIT " + Expr(q.OffsetClause.FetchExpression);
+            }
+            if (top != null) sb += Top(top, q.OrderByClause != null);
+            return sb;
+        }
+
+        string Top(TopRowFilter top, bool ordered)
+        {
+            var n = Expr(top.Expression);
+            if (top.Percent)
+            {
+                if (top.Expression is IntegerLiteral { Value: "100" } || top.Expression is ParenthesisExpression { Expression: IntegerLiteral { Value: "100" } }) return "";
+                throw Unsupported(top, "TOP PERCENT");
+            }
+            if (top.WithTies && ordered) return " FETCH FIRST (" + n + ") ROWS WITH TIES";
+            return " LIMIT " + n;
+        }
+
+        public string OrderBy(OrderByClause o) =>
+            "ORDER BY " + string.Join(", ", o.OrderByElements.Select(e =>
+                Expr(e.Expression) + (e.SortOrder == SortOrder.Descending ? " DESC NULLS LAST" : " NULLS FIRST")));
+
+        string Spec(QuerySpecification s, bool forAssignment = false)
+        {
+            if (s.ForClause is XmlForClause xml) return XmlPath(s, xml);
+            if (s.ForClause != null) throw Unsupported(s.ForClause, "FOR " + s.ForClause.GetType().Name);
+            var sb = new System.Text.StringBuilder("SELECT ");
+            if (s.UniqueRowFilter == UniqueRowFilter.Distinct) sb.Append("DISTINCT ");
+            sb.Append(string.Join(", ", s.SelectElements.Select(SelectElement)));
+            sb.Append(FromWhere(s.FromClause, s.WhereClause));
+            if (s.GroupByClause != null)
+            {
+                var g = s.GroupByClause;
+                var items = g.GroupingSpecifications.Select(Grouping).ToList();
+                if (g.GroupByOption == GroupByOption.Rollup) sb.Append(" GROUP BY ROLLUP (" + string.Join(", ", items) + ")");
+                else if (g.GroupByOption == GroupByOption.Cube) sb.Append(" GROUP BY CUBE (" + string.Join(", ", items) + ")");
+                else sb.Append(" GROUP BY " + string.Join(", ", items));
+            }
+            if (s.HavingClause != null) sb.Append(" HAVING " + Bool(s.HavingClause.SearchCondition));
+            return sb.ToString();
+        }
+
+        string Grouping(GroupingSpecification g) => g switch
+        {
+            ExpressionGroupingSpecification e => Expr(e.Expression),
+            RollupGroupingSpecification r => "ROLLUP (" + string.Join(", ", r.Arguments.Select(Grouping)) + ")",
+            CubeGroupingSpecification c => "CUBE (" + string.Join(", ", c.Arguments.Select(Grouping)) + ")",
+            CompositeGroupingSpecification c => "(" + string.Join(", ", c.Items.Select(Grouping)) + ")",
+            GrandTotalGroupingSpecification => "()",
+            _ => throw Unsupported(g)
+        };
+
+        string FromWhere(FromClause from, WhereClause where)
+        {
+            var sb = "";
+            if (from != null && from.TableReferences.Count > 0) sb += " FROM " + string.Join(", ", from.TableReferences.Select(TableRef));
+            if (where != null)
+            {
+                if (where.Cursor != null) throw Unsupported(where, "WHERE CURRENT OF");
+                sb += " WHERE " + Bool(where.SearchCondition);
+            }
+            return sb;
+        }
+
+        string SelectElement(SelectElement e)
+        {
+            switch (e)
+            {
+                case SelectScalarExpression s:
+                    var x = Expr(s.Expression);
+                    return s.ColumnName != null ? x + " AS " + Q(s.ColumnName.Value) : x;
+                case SelectStarExpression star:
+                    return star.Qualifier == null ? "*" : string.Join(".", star.Qualifier.Identifiers.Select(i => Q(i.Value))) + ".*";
+                case SelectSetVariable v:
+                    if (v.AssignmentKind != AssignmentKind.Equals) throw Unsupported(v, "SELECT @v " + v.AssignmentKind);
+                    Cmd.AssignVariables.Add(v.Variable.Name);
+                    return Expr(v.Expression);
+            }
+            throw Unsupported(e);
+        }
+
+        /// <summary>(SELECT x FROM … FOR XML PATH('')) as string concatenation.</summary>
+        string XmlPath(QuerySpecification s, XmlForClause xml)
+        {
+            var path = xml.Options.FirstOrDefault(o => o.OptionKind == XmlForClauseOptions.Path);
+            if (path == null || path.Value != null && path.Value.Value != "" || s.SelectElements.Count != 1 || s.SelectElements[0] is not SelectScalarExpression el || el.ColumnName != null)
+                throw Unsupported(xml, "FOR XML");
+            var order = s.OrderByClause != null ? " " + OrderBy(s.OrderByClause) : "";
+            var sql = "SELECT CAST(string_agg(CAST(" + Expr(el.Expression) + " AS text), ''" + order + ") AS citext)" + FromWhere(s.FromClause, s.WhereClause);
+            if (s.GroupByClause != null) throw Unsupported(s.GroupByClause, "FOR XML with GROUP BY");
+            return sql;
+        }
+
+        string Alias(TableReferenceWithAlias t) => t.Alias != null ? " AS " + Q(t.Alias.Value) : "";
+        string AliasCols(TableReferenceWithAliasAndColumns t) =>
+            Alias(t) + (t.Columns.Count > 0 ? " (" + string.Join(", ", t.Columns.Select(i => Q(i.Value))) + ")" : "");
+
+        public string TableRef(TableReference t)
+        {
+            switch (t)
+            {
+                case NamedTableReference n:
+                    if (n.TableSampleClause != null) throw Unsupported(n, "TABLESAMPLE");
+                    return Obj(n.SchemaObject) + Alias(n);
+                case VariableTableReference v: return Q(v.Variable.Name) + Alias(v);
+                case QueryDerivedTable d: return "(" + Query(d.QueryExpression) + ")" + AliasCols(d);
+                case InlineDerivedTable i:
+                    return "(VALUES " + string.Join(", ", i.RowValues.Select(r => "(" + string.Join(", ", r.ColumnValues.Select(x => Expr(x))) + ")")) + ")" + AliasCols(i);
+                case QualifiedJoin j:
+                    var kind = j.QualifiedJoinType switch
+                    {
+                        QualifiedJoinType.Inner => " JOIN ",
+                        QualifiedJoinType.LeftOuter => " LEFT JOIN ",
+                        QualifiedJoinType.RightOuter => " RIGHT JOIN ",
+                        _ => " FULL JOIN "
+                    };
+                    return TableRef(j.FirstTableReference) + kind + TableRef(j.SecondTableReference) + " ON " + Bool(j.SearchCondition);
+                case UnqualifiedJoin u:
+                    return u.UnqualifiedJoinType switch
+                    {
+                        UnqualifiedJoinType.CrossJoin => TableRef(u.FirstTableReference) + " CROSS JOIN " + TableRef(u.SecondTableReference),
+                        UnqualifiedJoinType.CrossApply => TableRef(u.FirstTableReference) + " CROSS JOIN LATERAL " + TableRef(u.SecondTableReference),
+                        _ => TableRef(u.FirstTableReference) + " LEFT JOIN LATERAL " + TableRef(u.SecondTableReference) + " ON true",
+                    };
+                case JoinParenthesisTableReference p: return "(" + TableRef(p.Join) + ")";
+                case SchemaObjectFunctionTableReference f:
+                    return Obj(f.SchemaObject) + "(" + string.Join(", ", f.Parameters.Select(x => Expr(x))) + ")" + AliasCols(f);
+                case GlobalFunctionTableReference gf:
+                    var fn = gf.Name.Value.ToUpperInvariant();
+                    if (fn == "STRING_SPLIT") return "tsql.string_split(" + string.Join(", ", gf.Parameters.Select(x => Expr(x))) + ")" + Alias(gf);
+                    if (fn == "GENERATE_SERIES") return "generate_series(" + string.Join(", ", gf.Parameters.Select(x => Expr(x))) + ") AS " + (gf.Alias != null ? Q(gf.Alias.Value) : "\"generate_series\"") + " (\"value\")";
+                    throw new UnsupportedSqlException(208, gf.Name.Value, "Invalid object name '" + gf.Name.Value + "'.");
+            }
+            throw Unsupported(t);
+        }
+    }
+}

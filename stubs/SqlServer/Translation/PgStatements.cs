@@ -1,0 +1,273 @@
+// Part of the SQL Server stand-in (see Program.cs): T-SQL data and DDL statements -> PostgreSQL.
+using Microsoft.SqlServer.TransactSql.ScriptDom;
+
+namespace SqlServerStandIn.Translation
+{
+    sealed partial class Gen
+    {
+        public string Statement(TSqlStatement s)
+        {
+            switch (s)
+            {
+                case SelectStatement sel: return Select(sel);
+                case InsertStatement ins: return Insert(ins);
+                case UpdateStatement up: return Update(up);
+                case DeleteStatement del: return Delete(del);
+                case MergeStatement m: return Merge(m);
+                case CreateTableStatement ct: return CreateTable(ct);
+                case AlterTableAddTableElementStatement at: return AlterAdd(at);
+                case AlterTableAlterColumnStatement ac: return AlterColumn(ac);
+                case AlterTableDropTableElementStatement ad: return AlterDrop(ad);
+                case AlterTableConstraintModificationStatement: return "SELECT 1 WHERE false";
+                case DropTableStatement dt:
+                    return "DROP TABLE " + (dt.IsIfExists ? "IF EXISTS " : "") + string.Join(", ", dt.Objects.Select(Obj));
+                case TruncateTableStatement tt: return "TRUNCATE TABLE " + Obj(tt.TableName) + " RESTART IDENTITY";
+                case CreateIndexStatement ci: return CreateIndex(ci);
+                case DropIndexStatement di: return DropIndex(di);
+                case CreateViewStatement cv: return View(cv, false);
+                case AlterViewStatement av: return View(av, true);
+                case CreateOrAlterViewStatement cav: return View(cav, true);
+                case DropViewStatement dv: return "DROP VIEW " + (dv.IsIfExists ? "IF EXISTS " : "") + string.Join(", ", dv.Objects.Select(Obj));
+                case CreateSchemaStatement cs: return "CREATE SCHEMA " + Q(cs.Name.Value);
+                case DropSchemaStatement ds: return "DROP SCHEMA " + (ds.IsIfExists ? "IF EXISTS " : "") + Q(ds.Schema.BaseIdentifier.Value);
+                case SetIdentityInsertStatement si:
+                    return si.IsOn ? "SELECT 1 WHERE false" : "SELECT tsql.reseed_identity(" + Lit(NameText(si.Table)) + ")";
+                case DeclareTableVariableStatement dtv:
+                    var name = Q(dtv.Body.VariableName.Value);
+                    return "DROP TABLE IF EXISTS pg_temp." + name + "; CREATE TEMP TABLE " + name + " (" + TableElements(dtv.Body.Definition, name, out _) + ")";
+                case DbccStatement dbcc when dbcc.Command == DbccCommand.CheckIdent:
+                    var lits = dbcc.Literals.Select(l => l.Value switch { Literal lt => lt.Value, ColumnReferenceExpression cr => NameText(cr.MultiPartIdentifier), _ => l.Name }).ToList();
+                    return "SELECT tsql.checkident(" + Lit(lits.Count > 0 ? lits[0] : null) + ", " + (lits.Count > 2 && long.TryParse(lits[2], out var seed) ? seed.ToString() : "NULL") + ")";
+                case CreateSequenceStatement seq: return "CREATE SEQUENCE " + Obj(seq.Name);
+            }
+            throw Unsupported(s);
+        }
+
+        static string NameText(MultiPartIdentifier n) => string.Join(".", n.Identifiers.Select(i => i.Value));
+
+        // ---------------------------------------------------------------- SELECT
+
+        string Select(SelectStatement s)
+        {
+            var q = s.QueryExpression;
+            var sql = Ctes(s.WithCtesAndXmlNamespaces) + Query(q);
+            if (s.Into != null)
+            {
+                var temp = s.Into.BaseIdentifier.Value.StartsWith("#");
+                return "CREATE " + (temp ? "TEMP " : "") + "TABLE " + Obj(s.Into) + " AS " + sql;
+            }
+            if (Cmd.AssignVariables.Count == 0)
+            {
+                Cmd.ReturnsRows = true;
+                var first = First(q);
+                if (first != null) Cmd.ColumnNames = NamesOf(first.SelectElements);
+            }
+            return sql;
+        }
+
+        // ---------------------------------------------------------------- INSERT / UPDATE / DELETE / MERGE
+
+        string Returning(OutputClause o, OutputIntoClause into, out string intoPrefix, out string intoSuffix)
+        {
+            intoPrefix = intoSuffix = "";
+            var cols = o?.SelectColumns ?? into?.SelectColumns;
+            if (cols == null) return "";
+            inOutput = true;
+            var list = string.Join(", ", cols.Select(SelectElement));
+            inOutput = false;
+            if (into != null)
+            {
+                intoPrefix = "WITH \"__output\" AS (";
+                intoSuffix = ") INSERT INTO " + TableName(into.IntoTable)
+                    + (into.IntoTableColumns.Count > 0 ? " (" + string.Join(", ", into.IntoTableColumns.Select(c => Q(c.MultiPartIdentifier.Identifiers.Last().Value))) + ")" : "")
+                    + " SELECT * FROM \"__output\"";
+            }
+            else
+            {
+                Cmd.ReturnsRows = true;
+                Cmd.ColumnNames = NamesOf(cols.Select(c => c is SelectScalarExpression sc && sc.ColumnName == null && sc.Expression is ColumnReferenceExpression ? sc : c));
+            }
+            return " RETURNING " + list;
+        }
+
+        string Insert(InsertStatement st)
+        {
+            var i = st.InsertSpecification;
+            if (i.TopRowFilter != null) throw Unsupported(i.TopRowFilter, "INSERT TOP");
+            var sql = "INSERT INTO " + TableName(i.Target);
+            if (i.Columns.Count > 0) sql += " (" + string.Join(", ", i.Columns.Select(c => Q(c.MultiPartIdentifier.Identifiers.Last().Value))) + ")";
+            switch (i.InsertSource)
+            {
+                case ValuesInsertSource v:
+                    sql += v.IsDefaultValues ? " DEFAULT VALUES"
+                        : " VALUES " + string.Join(", ", v.RowValues.Select(r => "(" + string.Join(", ", r.ColumnValues.Select(x => Expr(x, true))) + ")"));
+                    break;
+                case SelectInsertSource ss:
+                    sql += " " + Query(ss.Select);
+                    break;
+                default: throw Unsupported(i.InsertSource, "INSERT … EXEC");
+            }
+            var ret = Returning(i.OutputClause, i.OutputIntoClause, out var pre, out var post);
+            return Ctes(st.WithCtesAndXmlNamespaces) + pre + sql + ret + post;
+        }
+
+        /// <summary>When the target names a table of the FROM clause (by alias or name): that reference.</summary>
+        static NamedTableReference FindTarget(TableReference target, FromClause from)
+        {
+            if (from == null || target is not NamedTableReference nt) return null;
+            var name = nt.SchemaObject.BaseIdentifier.Value;
+            NamedTableReference found = null;
+            void Walk(TableReference t)
+            {
+                switch (t)
+                {
+                    case NamedTableReference n:
+                        if (found != null) return;
+                        if (n.Alias != null ? n.Alias.Value.Equals(name, StringComparison.OrdinalIgnoreCase) && nt.SchemaObject.SchemaIdentifier == null
+                                            : n.SchemaObject.BaseIdentifier.Value.Equals(name, StringComparison.OrdinalIgnoreCase)) found = n;
+                        break;
+                    case JoinTableReference j: Walk(j.FirstTableReference); Walk(j.SecondTableReference); break;
+                    case JoinParenthesisTableReference p: Walk(p.Join); break;
+                }
+            }
+            foreach (var t in from.TableReferences) Walk(t);
+            return found;
+        }
+
+        /// <summary>SET @v = col = expr / SET @v = expr in an UPDATE: the variables take the updated row's values (RETURNING).</summary>
+        readonly List<string> varReturns = new List<string>();
+
+        string Assignments(IList<SetClause> sets, out List<string> cols, out List<string> values)
+        {
+            cols = new List<string>();
+            values = new List<string>();
+            foreach (var sc in sets)
+            {
+                if (sc is not AssignmentSetClause a) throw Unsupported(sc, "SET in UPDATE");
+                if (a.Column == null)
+                {
+                    Cmd.AssignVariables.Add(a.Variable.Name);
+                    varReturns.Add(Expr(a.NewValue));
+                    continue;
+                }
+                var col = Q(a.Column.MultiPartIdentifier.Identifiers.Last().Value);
+                var v = Expr(a.NewValue, true);
+                var op = a.AssignmentKind switch
+                {
+                    AssignmentKind.Equals => null,
+                    AssignmentKind.AddEquals => "+",
+                    AssignmentKind.SubtractEquals => "-",
+                    AssignmentKind.MultiplyEquals => "*",
+                    AssignmentKind.DivideEquals => "/",
+                    AssignmentKind.ModEquals => "%",
+                    AssignmentKind.BitwiseAndEquals => "&",
+                    AssignmentKind.BitwiseOrEquals => "|",
+                    _ => "#"
+                };
+                if (op != null) v = Column(a.Column) + " " + op + " (" + v + ")";
+                if (a.Variable != null)
+                {
+                    Cmd.AssignVariables.Add(a.Variable.Name);
+                    varReturns.Add(col);
+                }
+                cols.Add(col);
+                values.Add(v);
+            }
+            return string.Join(", ", cols.Zip(values, (c, v) => c + " = " + v));
+        }
+
+        string Update(UpdateStatement st)
+        {
+            var u = st.UpdateSpecification;
+            var ctes = Ctes(st.WithCtesAndXmlNamespaces);
+            var found = FindTarget(u.Target, u.FromClause);
+            string sql;
+            if (found != null)
+            {
+                // The target is a table of the FROM clause: each of its rows takes the values of its first joined row.
+                var table = Obj(found.SchemaObject);
+                var alias = found.Alias != null ? Q(found.Alias.Value) : Q(found.SchemaObject.BaseIdentifier.Value);
+                var from = FromWhere(u.FromClause, u.WhereClause);
+                Assignments(u.SetClauses, out var cols, out var values);
+                var limit = u.TopRowFilter != null ? Top(u.TopRowFilter, false) : "";
+                sql = "UPDATE " + table + " AS \"__target\" SET (" + string.Join(", ", cols) + ") = (SELECT " + string.Join(", ", values)
+                    + FromWhere(u.FromClause, null) + " WHERE " + alias + ".ctid = \"__target\".ctid"
+                    + (u.WhereClause != null ? " AND (" + Bool(u.WhereClause.SearchCondition) + ")" : "") + " LIMIT 1)"
+                    + " WHERE \"__target\".ctid IN (SELECT " + alias + ".ctid" + from + limit + ")";
+                if (cols.Count == 1) sql = sql.Replace("SET (" + cols[0] + ") = (SELECT", "SET " + cols[0] + " = (SELECT");
+            }
+            else
+            {
+                var target = TableName(u.Target) + (u.Target is NamedTableReference n && n.Alias != null ? " AS " + Q(n.Alias.Value) : "");
+                sql = "UPDATE " + target + " SET " + Assignments(u.SetClauses, out _, out _);
+                if (u.TopRowFilter != null)
+                    sql += " WHERE ctid IN (SELECT ctid FROM " + TableName(u.Target) + FromWhere(null, u.WhereClause) + Top(u.TopRowFilter, false) + ")";
+                else
+                {
+                    if (u.FromClause != null) sql += " FROM " + string.Join(", ", u.FromClause.TableReferences.Select(TableRef));
+                    if (u.WhereClause != null) sql += FromWhere(null, u.WhereClause);
+                }
+            }
+            var ret = Returning(u.OutputClause, u.OutputIntoClause, out var pre, out var post);
+            if (varReturns.Count > 0)
+            {
+                if (ret != "") throw Unsupported(u.OutputClause, "OUTPUT with SET @variable");
+                ret = " RETURNING " + string.Join(", ", varReturns);
+            }
+            return ctes + pre + sql + ret + post;
+        }
+
+        string Delete(DeleteStatement st)
+        {
+            var d = st.DeleteSpecification;
+            var ctes = Ctes(st.WithCtesAndXmlNamespaces);
+            var found = FindTarget(d.Target, d.FromClause);
+            string sql;
+            var limit = d.TopRowFilter != null ? Top(d.TopRowFilter, false) : "";
+            if (found != null)
+            {
+                var alias = found.Alias != null ? Q(found.Alias.Value) : Q(found.SchemaObject.BaseIdentifier.Value);
+                sql = "DELETE FROM " + Obj(found.SchemaObject) + " AS \"__target\" WHERE \"__target\".ctid IN (SELECT " + alias + ".ctid" + FromWhere(d.FromClause, d.WhereClause) + limit + ")";
+            }
+            else
+            {
+                sql = "DELETE FROM " + TableName(d.Target);
+                if (d.TopRowFilter != null)
+                    sql += " WHERE ctid IN (SELECT ctid FROM " + TableName(d.Target) + FromWhere(null, d.WhereClause) + limit + ")";
+                else
+                {
+                    if (d.FromClause != null) sql += " USING " + string.Join(", ", d.FromClause.TableReferences.Select(TableRef));
+                    if (d.WhereClause != null) sql += FromWhere(null, d.WhereClause);
+                }
+            }
+            var ret = Returning(d.OutputClause, d.OutputIntoClause, out var pre, out var post);
+            return ctes + pre + sql + ret + post;
+        }
+
+        string Merge(MergeStatement st)
+        {
+            var m = st.MergeSpecification;
+            if (m.OutputClause != null || m.OutputIntoClause != null) throw Unsupported(m.OutputClause, "MERGE OUTPUT");
+            var sql = Ctes(st.WithCtesAndXmlNamespaces) + "MERGE INTO " + TableName(m.Target)
+                + (m.TableAlias != null ? " AS " + Q(m.TableAlias.Value) : m.Target is NamedTableReference nt && nt.Alias != null ? " AS " + Q(nt.Alias.Value) : "")
+                + " USING " + TableRef(m.TableReference) + " ON " + Bool(m.SearchCondition);
+            foreach (var a in m.ActionClauses)
+            {
+                if (a.Condition == MergeCondition.NotMatchedBySource) throw Unsupported(a, "WHEN NOT MATCHED BY SOURCE");
+                sql += a.Condition == MergeCondition.Matched ? " WHEN MATCHED" : " WHEN NOT MATCHED";
+                if (a.SearchCondition != null) sql += " AND " + Bool(a.SearchCondition);
+                sql += " THEN ";
+                switch (a.Action)
+                {
+                    case UpdateMergeAction um: sql += "UPDATE SET " + Assignments(um.SetClauses, out _, out _); break;
+                    case DeleteMergeAction: sql += "DELETE"; break;
+                    case InsertMergeAction im:
+                        sql += "INSERT" + (im.Columns.Count > 0 ? " (" + string.Join(", ", im.Columns.Select(c => Q(c.MultiPartIdentifier.Identifiers.Last().Value))) + ")" : "")
+                            + (im.Source.IsDefaultValues ? " DEFAULT VALUES" : " VALUES (" + string.Join(", ", im.Source.RowValues[0].ColumnValues.Select(x => Expr(x, true))) + ")");
+                        break;
+                }
+            }
+            return sql;
+        }
+    }
+}
