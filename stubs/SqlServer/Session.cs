@@ -43,8 +43,12 @@ namespace SqlServerStandIn
         public string Database { get; private set; }
         public int TranCount { get; private set; }
         public string Isolation = "READ COMMITTED";
-        public bool XactAbort, NoCount;
+        public bool XactAbort, NoCount, FmtOnly;
+        /// <summary>The table and columns of the INSERT BULK whose rows the next bulk load message brings.</summary>
+        public (string Table, List<string> Columns)? PendingBulk;
         long _tranId;
+        /// <summary>The reply being built for the current request.</summary>
+        public TokenWriter Output { get; private set; }
 
         public Session(Settings cfg, TcpClient client) { _cfg = cfg; _client = client; }
 
@@ -57,21 +61,18 @@ namespace SqlServerStandIn
                 if (!Login()) return;
                 while (_tds.Read() is var (type, status, data))
                 {
-                    var w = new TokenWriter();
-                    if ((status & 0x08) != 0) Reset();
-                    switch (type)
+                    var w = Output = new TokenWriter();
+                    try
                     {
-                        case Tds.SqlBatch:
-                            var r = new TdsReader(data);
-                            r.SkipHeaders();
-                            var text = r.Unicode((int)(data.Length - r.Position) / 2);
-                            new Runner(this, w).RunBatch(text);
-                            break;
-                        case Tds.Rpc: Rpc(data, w); break;
-                        case Tds.TransactionManager: TransactionRequest(data, w); break;
-                        case Tds.Attention: w.Done(0xFD, Tds.DoneAttn, 0, 0); break;
-                        case Tds.BulkLoad: BulkLoad(data, w); break;
-                        default: throw new InvalidDataException($"TDS message type {type}");
+                        if ((status & 0x08) != 0) Reset();
+                        Request(type, data, w);
+                    }
+                    catch (Exception e) when (e is not (IOException or InvalidDataException or SocketException))
+                    {
+                        Program.Log($"session {Spid}: {e}");
+                        w = new TokenWriter();
+                        Error(w, new SqlError(50000, "The SQL Server stand-in failed: " + e.Message));
+                        w.Done(0xFD, Tds.DoneError, 0, 0);
                     }
                     _tds.Write(Tds.Reply, w.ToArray());
                 }
@@ -83,6 +84,23 @@ namespace SqlServerStandIn
             finally
             {
                 foreach (var c in _pg.Values) c.Dispose();
+            }
+        }
+
+        void Request(byte type, byte[] data, TokenWriter w)
+        {
+            switch (type)
+            {
+                case Tds.SqlBatch:
+                    var r = new TdsReader(data);
+                    r.SkipHeaders();
+                    new Runner(this, w).RunBatch(r.Unicode((int)(data.Length - r.Position) / 2));
+                    break;
+                case Tds.Rpc: Rpc(data, w); break;
+                case Tds.TransactionManager: TransactionRequest(data, w); break;
+                case Tds.Attention: w.Done(0xFD, Tds.DoneAttn, 0, 0); break;
+                case Tds.BulkLoad: BulkLoad(data, w); break;
+                default: throw new InvalidDataException($"TDS message type {type}");
             }
         }
 
@@ -160,7 +178,7 @@ namespace SqlServerStandIn
         {
             if (TranCount > 0) EndTransaction(false);
             foreach (var c in _pg.Values) Execute(c, "DISCARD ALL", null);
-            XactAbort = NoCount = false;
+            XactAbort = NoCount = FmtOnly = false;
             Isolation = "READ COMMITTED";
             Database = _loginDatabase;
         }
@@ -221,7 +239,7 @@ namespace SqlServerStandIn
             try
             {
                 if (Current() == mark) return;
-                if (sql != "") Execute(c, sql, null);
+                if (sql != "") { Execute(c, sql, null); c.ReloadTypes(); }
                 Execute(c, $"COMMENT ON DATABASE \"{c.Database.Replace("\"", "\"\"")}\" IS '{mark}'", null);
             }
             finally { Execute(c, "SELECT pg_advisory_unlock(7140)", null); }
@@ -237,11 +255,12 @@ namespace SqlServerStandIn
             w.Message(false, 5701, 1, 0, $"Changed database context to '{db}'.", _cfg.ServerName, "", 1);
         }
 
-        public void CreateDatabase(string name)
+        /// <summary>A new database, set up for the generator's SQL (unless a restore brings its own).</summary>
+        public void CreateDatabase(string name, bool setup = true)
         {
             if (Resolve(name) != null) throw new SqlError(1801, $"Database '{name}' already exists. Choose a different database name.");
             Execute(Connection("master"), $"CREATE DATABASE \"{name.Replace("\"", "\"\"")}\"", null);
-            Connection(name);
+            if (setup) Connection(name);
         }
 
         public void DropDatabase(string name)
@@ -271,7 +290,11 @@ namespace SqlServerStandIn
             catch (SqlError)
             {
                 if (guard) Execute(c, "ROLLBACK TO SAVEPOINT standin_statement", null);
-                else if (TranCount > 0) { EndTransaction(false); }
+                else if (TranCount > 0)
+                {
+                    EndTransaction(false); // XACT_ABORT: the error ends the whole transaction
+                    Output?.EnvChange(10, Array.Empty<byte>(), TransactionDescriptor);
+                }
                 throw;
             }
         }
@@ -307,7 +330,9 @@ namespace SqlServerStandIn
 
         static object ReadValue(NpgsqlDataReader rd, int i)
         {
-            var v = rd.GetValue(i);
+            object v;
+            try { v = rd.GetValue(i); }
+            catch (Exception e) when (e is InvalidCastException or NotSupportedException) { v = rd.GetFieldValue<string>(i); }
             return v is Array and not byte[] ? string.Join(",", ((Array)v).Cast<object>()) : v;
         }
 
@@ -385,15 +410,20 @@ namespace SqlServerStandIn
             w?.EnvChange(10, Array.Empty<byte>(), TransactionDescriptor);
         }
 
+        readonly HashSet<string> _savepoints = new(StringComparer.OrdinalIgnoreCase);
+        public bool IsSavepoint(string name) => _savepoints.Contains(name);
+
         public void Save(string name)
         {
             if (TranCount == 0) throw new SqlError(628, "Cannot issue SAVE TRANSACTION when there is no active transaction.");
+            _savepoints.Add(name);
             foreach (var c in _inTran) Execute(c, $"SAVEPOINT \"{name}\"", null);
         }
 
         void EndTransaction(bool commit)
         {
             TranCount = 0;
+            _savepoints.Clear();
             SqlError failed = null;
             foreach (var c in _inTran)
             {
@@ -437,7 +467,5 @@ namespace SqlServerStandIn
 
         public void Error(TokenWriter w, SqlError e) => w.Message(true, e.Number, e.State, e.Severity, e.Message, _cfg.ServerName, e.Procedure, e.Line);
         public void Info(TokenWriter w, string text, int number = 0, byte state = 1) => w.Message(false, number, state, 0, text, _cfg.ServerName, "", 1);
-        public string ServerName => _cfg.ServerName;
-        public string Login_ => _login;
     }
 }

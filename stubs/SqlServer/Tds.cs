@@ -101,7 +101,7 @@ namespace SqlServerStandIn
         public void Message(bool error, int number, byte state, byte severity, string text, string server, string proc, int line) =>
             Token(error ? (byte)0xAA : (byte)0xAB, w =>
             {
-                w.Write(number); w.Write(state); w.Write(severity); w.UsVarChar(text); w.BVarChar(server); w.BVarChar(proc); w.Write(line);
+                w.Write(number); w.Write(state); w.Write(severity); w.UsVarChar(text.Length > 4000 ? text[..4000] : text); w.BVarChar(server); w.BVarChar(proc); w.Write(line);
             });
 
         public void EnvChange(byte type, string now, string before) => Token(0xE3, w => { w.Write(type); w.BVarChar(now); w.BVarChar(before); });
@@ -252,91 +252,115 @@ namespace SqlServerStandIn
         /// <summary>A TYPE_INFO then its value, as sent for RPC parameters: the SQL type text and the value.</summary>
         public (string SqlType, object Value) TypedValue()
         {
+            var t = TypeInfo();
+            return (t.SqlType, Value(t));
+        }
+
+        /// <summary>A TYPE_INFO: the TDS type, its length, precision and scale, and the SQL type it declares.</summary>
+        public (byte Type, int Max, byte Precision, byte Scale, string SqlType) TypeInfo()
+        {
             byte t = ReadByte();
+            int max = 0; byte p = 0, s = 0;
             switch (t)
             {
-                case 0x26: { ReadByte(); int n = ReadByte(); return (n switch { 1 => "tinyint", 2 => "smallint", 8 => "bigint", _ => "int" }, n switch { 0 => null, 1 => ReadByte(), 2 => ReadInt16(), 4 => ReadInt32(), _ => (object)ReadInt64() }); }
-                case 0x30: return ("tinyint", ReadByte());
-                case 0x34: return ("smallint", ReadInt16());
-                case 0x38: return ("int", ReadInt32());
-                case 0x7F: return ("bigint", ReadInt64());
-                case 0x32: return ("bit", ReadByte() != 0);
-                case 0x68: { ReadByte(); int n = ReadByte(); return ("bit", n == 0 ? null : ReadByte() != 0); }
-                case 0x6D: { ReadByte(); int n = ReadByte(); return (n == 4 ? "real" : "float", n switch { 0 => null, 4 => ReadSingle(), _ => (object)ReadDouble() }); }
+                case 0x26: case 0x68: case 0x6D: case 0x6E: case 0x6F: case 0x24: max = ReadByte(); break;
+                case 0x6A: case 0x6C: max = ReadByte(); p = ReadByte(); s = ReadByte(); break;
+                case 0x29: case 0x2A: case 0x2B: s = ReadByte(); break;
+                case 0xE7: case 0xEF: case 0xA7: case 0xAF: max = ReadUInt16(); ReadBytes(5); break;
+                case 0xA5: case 0xAD: max = ReadUInt16(); break;
+                case 0x63: case 0x23: case 0x22: max = ReadInt32(); if (t != 0x22) ReadBytes(5); break;
+                case 0xF1: if (ReadByte() != 0) { BVarChar(); BVarChar(); UsVarChar(); } break;
+            }
+            string type = t switch
+            {
+                0x26 => max switch { 1 => "tinyint", 2 => "smallint", 8 => "bigint", _ => "int" },
+                0x30 => "tinyint", 0x34 => "smallint", 0x38 => "int", 0x7F => "bigint", 0x32 or 0x68 => "bit",
+                0x6D => max == 4 ? "real" : "float", 0x3B => "real", 0x3E => "float",
+                0x6E or 0x3C or 0x7A => "money", 0x6A or 0x6C => $"decimal({p},{s})",
+                0x6F or 0x3D or 0x3A => "datetime", 0x28 => "date", 0x29 => "time", 0x2A => "datetime2", 0x2B => "datetimeoffset",
+                0x24 => "uniqueidentifier",
+                0xE7 or 0xEF or 0xA7 or 0xAF => (t == 0xE7 ? "nvarchar" : t == 0xEF ? "nchar" : t == 0xA7 ? "varchar" : "char") +
+                    (max == 0xFFFF ? "(max)" : $"({(t is 0xE7 or 0xEF ? max / 2 : max)})"),
+                0xA5 or 0xAD => "varbinary(" + (max == 0xFFFF ? "max" : max.ToString()) + ")",
+                0x63 => "ntext", 0x23 => "text", 0x22 => "image", 0xF1 => "xml",
+                _ => throw new NotSupportedException($"TDS type 0x{t:X2}")
+            };
+            return (t, max, p, s, type);
+        }
+
+        /// <summary>A value of a TYPE_INFO (RPC parameter or bulk load row).</summary>
+        public object Value((byte Type, int Max, byte Precision, byte Scale, string SqlType) ti, bool inRow = false)
+        {
+            byte t = ti.Type;
+            switch (t)
+            {
+                case 0x30: return ReadByte();
+                case 0x34: return ReadInt16();
+                case 0x38: return ReadInt32();
+                case 0x7F: return ReadInt64();
+                case 0x32: return ReadByte() != 0;
+                case 0x3B: return ReadSingle();
+                case 0x3E: return ReadDouble();
+                case 0x26: { int n = ReadByte(); return n switch { 0 => null, 1 => ReadByte(), 2 => ReadInt16(), 4 => ReadInt32(), _ => (object)ReadInt64() }; }
+                case 0x68: { int n = ReadByte(); return n == 0 ? null : ReadByte() != 0; }
+                case 0x6D: { int n = ReadByte(); return n switch { 0 => null, 4 => ReadSingle(), _ => (object)ReadDouble() }; }
                 case 0x6E: case 0x3C: case 0x7A:
                     {
-                        int n = t == 0x6E ? Len() : t == 0x3C ? 8 : 4;
-                        if (n == 0) return ("money", null);
+                        int n = t == 0x6E ? ReadByte() : t == 0x3C ? 8 : 4;
+                        if (n == 0) return null;
                         long raw = n == 4 ? ReadInt32() : ((long)ReadInt32() << 32) | ReadUInt32();
-                        return ("money", raw / 10000m);
+                        return raw / 10000m;
                     }
                 case 0x6A: case 0x6C:
                     {
-                        ReadByte(); byte p = ReadByte(), s = ReadByte(); int n = ReadByte();
-                        var type = $"decimal({p},{s})";
-                        if (n == 0) return (type, null);
+                        int n = ReadByte();
+                        if (n == 0) return null;
                         bool pos = ReadByte() == 1;
                         var m = new BigInteger(ReadBytes(n - 1), isUnsigned: true);
-                        var d = (decimal)m / (decimal)BigInteger.Pow(10, s);
-                        return (type, pos ? d : -d);
+                        var d = (decimal)m / (decimal)BigInteger.Pow(10, ti.Scale);
+                        return pos ? d : -d;
                     }
-                case 0x6F: case 0x3D:
+                case 0x6F: case 0x3D: case 0x3A:
                     {
-                        int n = t == 0x3D ? 8 : Len();
-                        if (n == 0) return ("datetime", null);
-                        if (n == 4) { int dd = ReadUInt16(), mm = ReadUInt16(); return ("datetime", new DateTime(1900, 1, 1).AddDays(dd).AddMinutes(mm)); }
+                        int n = t == 0x3D ? 8 : t == 0x3A ? 4 : ReadByte();
+                        if (n == 0) return null;
+                        if (n == 4) { int dd = ReadUInt16(), mm = ReadUInt16(); return new DateTime(1900, 1, 1).AddDays(dd).AddMinutes(mm); }
                         int days = ReadInt32(); uint ticks = ReadUInt32();
-                        return ("datetime", new DateTime(1900, 1, 1).AddDays(days).AddTicks((long)Math.Round(ticks * (TimeSpan.TicksPerSecond / 300.0))));
+                        return new DateTime(1900, 1, 1).AddDays(days).AddTicks((long)Math.Round(ticks * (TimeSpan.TicksPerSecond / 300.0)));
                     }
-                case 0x28: { int n = ReadByte(); return ("date", n == 0 ? null : DateTime.MinValue.AddDays(ReadDays())); }
+                case 0x28: return ReadByte() == 0 ? null : DateTime.MinValue.AddDays(ReadDays());
                 case 0x29: case 0x2A: case 0x2B:
                     {
-                        byte scale = ReadByte(); int n = ReadByte();
-                        string type = t == 0x29 ? "time" : t == 0x2A ? "datetime2" : "datetimeoffset";
-                        if (n == 0) return (type, null);
-                        int tl = scale <= 2 ? 3 : scale <= 4 ? 4 : 5;
+                        if (ReadByte() == 0) return null;
+                        int tl = ti.Scale <= 2 ? 3 : ti.Scale <= 4 ? 4 : 5;
                         var tb = new byte[8]; Read(tb, 0, tl);
-                        var time = new TimeSpan(BitConverter.ToInt64(tb) * (long)Math.Pow(10, 7 - scale));
-                        if (t == 0x29) return (type, time);
+                        var time = new TimeSpan(BitConverter.ToInt64(tb) * (long)Math.Pow(10, 7 - ti.Scale));
+                        if (t == 0x29) return time;
                         var dt = DateTime.MinValue.AddDays(ReadDays()) + time;
-                        if (t == 0x2A) return (type, dt);
+                        if (t == 0x2A) return dt;
                         short off = ReadInt16();
-                        return (type, new DateTimeOffset(dt.AddMinutes(off), TimeSpan.FromMinutes(off)));
+                        return new DateTimeOffset(dt.AddMinutes(off), TimeSpan.FromMinutes(off));
                     }
-                case 0x24: { ReadByte(); int n = ReadByte(); return ("uniqueidentifier", n == 0 ? null : new Guid(ReadBytes(16))); }
+                case 0x24: return ReadByte() == 0 ? null : new Guid(ReadBytes(16));
                 case 0xE7: case 0xEF: case 0xA7: case 0xAF:
                     {
-                        int max = ReadUInt16(); ReadBytes(5);
-                        bool uni = t == 0xE7 || t == 0xEF;
-                        string type = (t == 0xE7 ? "nvarchar" : t == 0xEF ? "nchar" : t == 0xA7 ? "varchar" : "char") + (max == 0xFFFF ? "(max)" : $"({(uni ? max / 2 : max)})");
-                        var b = max == 0xFFFF ? Plp() : Short();
-                        return (type, b == null ? null : (uni ? Encoding.Unicode : Encoding.Latin1).GetString(b));
+                        var b = ti.Max == 0xFFFF ? Plp() : Short();
+                        return b == null ? null : (t is 0xE7 or 0xEF ? Encoding.Unicode : Encoding.Latin1).GetString(b);
                     }
-                case 0xA5: case 0xAD:
-                    {
-                        int max = ReadUInt16();
-                        var b = max == 0xFFFF ? Plp() : Short();
-                        return ("varbinary(" + (max == 0xFFFF ? "max" : max.ToString()) + ")", b);
-                    }
+                case 0xA5: case 0xAD: return ti.Max == 0xFFFF ? Plp() : Short();
                 case 0x63: case 0x23: case 0x22:
                     {
-                        ReadInt32(); if (t != 0x22) ReadBytes(5);
+                        if (inRow) { int ptr = ReadByte(); if (ptr == 0) return null; ReadBytes(ptr + 8); } // text pointer, timestamp
                         int n = ReadInt32();
-                        if (n == -1) return (t == 0x22 ? "image" : t == 0x63 ? "ntext" : "text", null);
+                        if (n == -1) return null;
                         var b = ReadBytes(n);
-                        return t == 0x22 ? ("image", b) : t == 0x63 ? ("ntext", Encoding.Unicode.GetString(b)) : ("text", Encoding.Latin1.GetString(b));
+                        return t == 0x22 ? b : t == 0x63 ? Encoding.Unicode.GetString(b) : Encoding.Latin1.GetString(b);
                     }
-                case 0xF1:
-                    {
-                        if (ReadByte() != 0) { BVarChar(); BVarChar(); UsVarChar(); }
-                        var b = Plp();
-                        return ("xml", b == null ? null : Encoding.Unicode.GetString(b));
-                    }
-                default: throw new NotSupportedException($"parameter type 0x{t:X2}");
+                case 0xF1: { var b = Plp(); return b == null ? null : Encoding.Unicode.GetString(b); }
+                default: throw new NotSupportedException($"TDS type 0x{t:X2}");
             }
         }
 
-        int Len() { ReadByte(); return ReadByte(); } // max length, then this value's length
         int ReadDays() { var b = ReadBytes(3); return b[0] | b[1] << 8 | b[2] << 16; }
         byte[] Short() { int n = ReadUInt16(); return n == 0xFFFF ? null : ReadBytes(n); }
         byte[] Plp()
