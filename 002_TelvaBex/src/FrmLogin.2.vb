@@ -143,9 +143,9 @@ Partial Public Class FrmLogin
             .StartupPath = Application.StartupPath,
             .ExecutablePath = Application.ExecutablePath,
             .RequiredAssemblyPaths = New String() {
-                Path.Combine(Application.StartupPath, "PrivaFen.dll"),
-                Path.Combine(Application.StartupPath, "DevExpress.Data.v24.2.dll"),
-                Path.Combine(Application.StartupPath, "DevExpress.XtraEditors.v24.2.dll")
+                Path.Combine(Application.StartupPath, Path.GetFileName(GetType(PrivaFen.MainLibalary.OsamaLibalary).Assembly.Location)),
+                Path.Combine(Application.StartupPath, Path.GetFileName(GetType(DevExpress.Data.Mask.NumericMaskManager).Assembly.Location)),
+                Path.Combine(Application.StartupPath, Path.GetFileName(GetType(DevExpress.XtraEditors.XtraForm).Assembly.Location))
             },
             .ReleaseManifestPath = "",
             .BackupPathProvider = AddressOf PrepareItemMasterMigrationBackupPath,

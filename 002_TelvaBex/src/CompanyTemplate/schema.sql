@@ -1,0 +1,4692 @@
+-- The company database's own tables, views and procedures, as a new company gets them (SilaCompanyTemplate.CreateSchema).
+-- Batches are split on GO lines and run in one transaction. Tables that the program creates itself when it first needs
+-- them (IF OBJECT_ID(...) IS NULL CREATE TABLE ...) are left to it. Columns are nullable; flags and amounts default to 0.
+
+CREATE TABLE [dbo].[tblarchivegeneralevent] (
+    [Action] char(1) NULL,
+    [Description] nvarchar(max) NULL,
+    [FileID] bigint NULL DEFAULT 0,
+    [FolderID] bigint NULL DEFAULT 0,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[tblinventoryrevaluationaudit] (
+    [MovementID] bigint NULL DEFAULT 0,
+    [NewCostTotal] decimal(18,3) NULL DEFAULT 0,
+    [NewUnitCost] decimal(18,3) NULL DEFAULT 0,
+    [OccurredAt] datetime NULL,
+    [OldCostTotal] decimal(18,3) NULL DEFAULT 0,
+    [OldUnitCost] decimal(18,3) NULL DEFAULT 0,
+    [TriggerDocumentType] bigint NULL DEFAULT 0,
+    [TriggerFatoraID] bigint NULL DEFAULT 0,
+    [UserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[tbllabspecimenno] (
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[tblmanufacturingoperationaudit] (
+    [AfterSnapshot] nvarchar(250) NULL,
+    [BeforeSnapshot] nvarchar(250) NULL,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [OccurredAt] datetime NULL,
+    [Operation] nvarchar(16) NULL,
+    [UserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[tblmedicalmedicationevent] (
+    [CreatedAt] datetime2 NULL,
+    [CreatedBy] nvarchar(100) NULL,
+    [EventType] nvarchar(40) NULL,
+    [NewStatus] nvarchar(250) NULL,
+    [OldStatus] nvarchar(250) NULL,
+    [PrescriptionID] bigint NULL DEFAULT 0,
+    [Reason] varchar(40) NULL,
+    [ScheduleID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblAccountTransaction] (
+    [AccountTreeID] bigint NULL DEFAULT 0,
+    [Amount] decimal(18,3) NULL DEFAULT 0,
+    [CurrID] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DocumentID] bigint NULL DEFAULT 0,
+    [PayloadHash] nvarchar(250) NULL,
+    [QaidID] bigint NULL DEFAULT 0,
+    [RowKind] bigint NULL DEFAULT 0,
+    [RowUuid] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SheetID] bigint NULL DEFAULT 0,
+    [TxnDate] datetime NULL,
+    [UserNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblAccountTxnCategory] (
+    [CategoryID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CategoryName] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [SortOrder] int NULL DEFAULT 0,
+    [TreeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblAlamalyat] (
+    [Almadfo] nvarchar(250) NULL,
+    [Alqema] nvarchar(250) NULL,
+    [AmalyaNo] bigint NULL DEFAULT 0,
+    [ComNo] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EiadaNo] bigint NULL DEFAULT 0,
+    [EiadaTypeNo] bigint NULL DEFAULT 0,
+    [EnterNo] bigint NULL DEFAULT 0,
+    [EnterTime] datetime NULL,
+    [ExitTime] datetime NULL,
+    [ItemID] bigint NULL DEFAULT 0,
+    [Note] nvarchar(max) NULL,
+    [QaidID] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [ShiftID] bigint NULL DEFAULT 0,
+    [SickNo] bigint NULL DEFAULT 0,
+    [UserName] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblAlamalyatHaraka] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AmalyaNo] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DocAlqema] nvarchar(250) NULL,
+    [DocNo] bigint NULL DEFAULT 0,
+    [DocType] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblAlqesm] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AlqesmName] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblArchiveFileMetadata] (
+    [Description] nvarchar(max) NULL,
+    [EditedAt] datetime NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [FileID] bigint NULL DEFAULT 0,
+    [NormalizedText] nvarchar(max) NULL,
+    [StorageKind] bigint NULL DEFAULT 0,
+    [Title] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblArchiveIndexJob] (
+    [ContentHash] nvarchar(250) NULL,
+    [EngineVersion] int NULL DEFAULT 0,
+    [Error] nvarchar(250) NULL,
+    [FileID] bigint NULL DEFAULT 0,
+    [JobID] bigint NULL DEFAULT 0,
+    [LeaseUntil] nvarchar(250) NULL,
+    [NextPart] nvarchar(250) NULL,
+    [OwnerToken] nvarchar(250) NULL,
+    [Priority] bigint NULL DEFAULT 0,
+    [RequestedAt] datetime NULL,
+    [RequestedBy] nvarchar(250) NULL,
+    [RevisionID] uniqueidentifier NULL,
+    [State] nvarchar(250) NULL,
+    [StorageKind] bigint NULL DEFAULT 0,
+    [UpdatedAt] datetime2(7) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblArchiveSearchPart] (
+    [Confidence] nvarchar(250) NULL,
+    [IsOcr] bit NULL DEFAULT 0,
+    [JobID] bigint NULL DEFAULT 0,
+    [Location] nvarchar(250) NULL,
+    [OriginalText] nvarchar(max) NULL,
+    [PartID] bigint NULL DEFAULT 0,
+    [Position] nvarchar(250) NULL,
+    [SearchText] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblBarcode] (
+    [BarcodeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Alard] nvarchar(250) NULL,
+    [Alertefa] nvarchar(250) NULL,
+    [Alhozma] nvarchar(250) NULL,
+    [Altol] nvarchar(250) NULL,
+    [BarcodeSale] bit NULL DEFAULT 0,
+    [BarcodeUnitID] bit NULL DEFAULT 0,
+    [Code] nvarchar(250) NULL,
+    [ItemBarcode] nvarchar(250) NULL,
+    [ItemID] bigint NULL DEFAULT 0,
+    [SubPackCode] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblBarcodeCreator] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Barcode] bit NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblBranch] (
+    [BranchID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BranchAddress] nvarchar(max) NULL,
+    [BranchDetails] nvarchar(max) NULL,
+    [BranchLogoPath] nvarchar(250) NULL,
+    [BranchName] nvarchar(250) NULL,
+    [BranchNo] bigint NULL DEFAULT 0,
+    [BranchPhone] nvarchar(250) NULL,
+    [DefaultKhazenaTreeID] bigint NULL DEFAULT 0,
+    [DefaultStoreID] bigint NULL DEFAULT 0,
+    [DefaultTreeCostID] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [HideBranch] bit NULL DEFAULT 0,
+    [InterBranchTreeID] bigint NULL DEFAULT 0,
+    [IsMainBranch] bit NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
+    [Number] bigint NULL DEFAULT 0,
+    [ParentName] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblBranchMigrationRow] (
+    [RunID] uniqueidentifier NULL,
+    [TableCode] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblBranchMigrationRun] (
+    [RunID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BackupPath] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [MappingText] nvarchar(max) NULL,
+    [PeriodFrom] nvarchar(250) NULL,
+    [PeriodTo] nvarchar(250) NULL,
+    [RowsAffected] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [UndoneDate] datetime NULL,
+    [UndoneUser] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblClinicalRecordRevision] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ActingDocNo] bigint NULL DEFAULT 0,
+    [ActingUserNo] bigint NULL DEFAULT 0,
+    [ActionKind] bigint NULL DEFAULT 0,
+    [CapturedSignedDate] datetime NULL,
+    [CapturedSignedTime] datetime NULL,
+    [CapturedSignedUser] nvarchar(250) NULL,
+    [ClinicalFormID] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [EncounterID] bigint NULL DEFAULT 0,
+    [FieldChangesJson] nvarchar(max) NULL,
+    [OriginalAuthorDocNo] bigint NULL DEFAULT 0,
+    [OriginalAuthorUserNo] bigint NULL DEFAULT 0,
+    [RecordID] bigint NULL DEFAULT 0,
+    [RecordKind] bigint NULL DEFAULT 0,
+    [RevisionNo] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SickNo] bigint NULL DEFAULT 0,
+    [SnapshotJson] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblCompany] (
+    [ComName] nvarchar(250) NULL,
+    [ComNo] bigint NULL DEFAULT 0,
+    [ComTamenName] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [TreeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblCrmAccess] (
+    [CanAmounts] bit NULL DEFAULT 0,
+    [CanArchive] bit NULL DEFAULT 0,
+    [CanAssign] bit NULL DEFAULT 0,
+    [CanExport] bit NULL DEFAULT 0,
+    [CanSend] bit NULL DEFAULT 0,
+    [Enabled] bigint NULL DEFAULT 0,
+    [RoleCode] nvarchar(250) NULL,
+    [RowVersion] nvarchar(250) NULL,
+    [TeamId] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblCrmActivity] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AcknowledgedUtc] datetime NULL,
+    [ActivityTypeId] bigint NULL DEFAULT 0,
+    [Archived] nvarchar(250) NULL,
+    [AssignedBy] bigint NULL DEFAULT 0,
+    [AssignedUtc] datetime NULL,
+    [CompletedUtc] datetime NULL,
+    [DealId] bigint NULL DEFAULT 0,
+    [DueDate] datetime NULL,
+    [Name] nvarchar(250) NULL,
+    [OwnerUser] nvarchar(250) NULL,
+    [PartyId] bigint NULL DEFAULT 0,
+    [Priority] bigint NULL DEFAULT 0,
+    [RowVersion] nvarchar(250) NULL,
+    [UpdatedUtc] datetime2 NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblCrmCase] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Archived] nvarchar(250) NULL,
+    [CategoryId] bigint NULL DEFAULT 0,
+    [CreatedUtc] datetime2 NULL,
+    [DueDate] datetime NULL,
+    [Name] nvarchar(250) NULL,
+    [OwnerUser] nvarchar(250) NULL,
+    [PartyId] bigint NULL DEFAULT 0,
+    [Priority] bigint NULL DEFAULT 0,
+    [ReopenCount] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblCrmContact] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Archived] nvarchar(250) NULL,
+    [Consent] nvarchar(250) NULL,
+    [PartyContactID] bigint NULL DEFAULT 0,
+    [PartyId] bigint NULL DEFAULT 0,
+    [WhatsApp] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblCrmDeal] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Archived] nvarchar(250) NULL,
+    [ClosedUtc] datetime NULL,
+    [CreatedUtc] datetime2 NULL,
+    [CurrencyId] bigint NULL DEFAULT 0,
+    [DueDate] datetime NULL,
+    [ExpectedDate] datetime NULL,
+    [ExpectedValue] decimal(18,3) NULL DEFAULT 0,
+    [IsQualified] bit NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
+    [OwnerUser] nvarchar(250) NULL,
+    [PartyId] bigint NULL DEFAULT 0,
+    [QualifiedUtc] datetime NULL,
+    [ResumeDate] datetime NULL,
+    [SourceId] bigint NULL DEFAULT 0,
+    [StageId] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblCrmDocument] (
+    [Available] nvarchar(250) NULL,
+    [Caption] nvarchar(250) NULL,
+    [DatabaseName] nvarchar(250) NULL,
+    [DocumentId] bigint NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [EntityId] bigint NULL DEFAULT 0,
+    [EntityKind] bigint NULL DEFAULT 0,
+    [PartyId] bigint NULL DEFAULT 0,
+    [PeriodLabel] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblCrmEvent] (
+    [Action] char(1) NULL,
+    [Details] nvarchar(max) NULL,
+    [EntityId] bigint NULL DEFAULT 0,
+    [EntityKind] bigint NULL DEFAULT 0,
+    [OccurredUtc] datetime NULL,
+    [PartyId] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblCrmField] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Archived] nvarchar(250) NULL,
+    [EntityKind] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblCrmFieldValue] (
+    [EntityId] bigint NULL DEFAULT 0,
+    [FieldId] bigint NULL DEFAULT 0,
+    [Value] decimal(18,3) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblCrmLookup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Archived] nvarchar(250) NULL,
+    [ColorKey] nvarchar(250) NULL,
+    [Kind] bigint NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
+    [RowVersion] nvarchar(250) NULL,
+    [SortOrder] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblCrmMessage] (
+    [ContactId] bigint NULL DEFAULT 0,
+    [CreatedUtc] datetime2 NULL,
+    [EntityId] bigint NULL DEFAULT 0,
+    [EntityKind] bigint NULL DEFAULT 0,
+    [PartyId] bigint NULL DEFAULT 0,
+    [Recipient] nvarchar(40) NULL,
+    [RequestId] uniqueidentifier NULL,
+    [UserNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblCrmParty] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Archived] nvarchar(250) NULL,
+    [CreatedUtc] datetime2 NULL,
+    [CreditDays] bigint NULL DEFAULT 0,
+    [DueDate] datetime NULL,
+    [Lat] nvarchar(250) NULL,
+    [Lng] nvarchar(250) NULL,
+    [LocationSource] nvarchar(250) NULL,
+    [LocationUtc] datetime NULL,
+    [Name] nvarchar(250) NULL,
+    [OwnerUser] nvarchar(250) NULL,
+    [PartyID] bigint NULL DEFAULT 0,
+    [Phone] nvarchar(250) NULL,
+    [PromisedPayDate] datetime NULL,
+    [SourceId] bigint NULL DEFAULT 0,
+    [TreeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblCrmPreference] (
+    [Kind] bigint NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
+    [RowVersion] nvarchar(250) NULL,
+    [UserNo] bigint NULL DEFAULT 0,
+    [Value] decimal(18,3) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblCrmSettings] (
+    [DefaultCreditDays] bigint NULL DEFAULT 0,
+    [Enabled] nvarchar(250) NULL,
+    [StaleDealDays] bigint NULL DEFAULT 0,
+    [Version] nvarchar(250) NULL,
+    [VisitMatchMeters] decimal(18,3) NULL DEFAULT 0,
+    [VisitProofEnabled] bit NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblCrmVisit] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ActivityId] bigint NULL DEFAULT 0,
+    [CheckInAccuracy] bit NULL DEFAULT 0,
+    [CheckInDenied] bit NULL DEFAULT 0,
+    [CheckInLat] bit NULL DEFAULT 0,
+    [CheckInLng] bit NULL DEFAULT 0,
+    [CheckInUtc] bit NULL DEFAULT 0,
+    [CheckOutAccuracy] bit NULL DEFAULT 0,
+    [CheckOutLat] bit NULL DEFAULT 0,
+    [CheckOutLng] bit NULL DEFAULT 0,
+    [CheckOutUtc] bit NULL DEFAULT 0,
+    [DistanceMeters] decimal(18,3) NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [PartyId] bigint NULL DEFAULT 0,
+    [PhotoFileID] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblCurrency] (
+    [CurrID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CurrCost] decimal(18,3) NULL DEFAULT 0,
+    [Currda] nvarchar(250) NULL,
+    [Currency] nvarchar(250) NULL,
+    [Currma] nvarchar(250) NULL,
+    [CurrMelsavel] nvarchar(250) NULL,
+    [CurrName] nvarchar(250) NULL,
+    [CurrNo] bigint NULL DEFAULT 0,
+    [CurrSarf] decimal(18,3) NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [MatchScore] nvarchar(250) NULL,
+    [Name] nvarchar(250) NULL,
+    [Number] bigint NULL DEFAULT 0,
+    [ParentName] nvarchar(250) NULL,
+    [Sheet_EsalCurrID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblCurrencyEsalCharge] (
+    [Amount] decimal(18,3) NULL DEFAULT 0,
+    [ChargeID] bigint NULL DEFAULT 0,
+    [CurrID] bigint NULL DEFAULT 0,
+    [CurrSarf] decimal(18,3) NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [EsalID] bigint NULL DEFAULT 0,
+    [LoadOnCost] decimal(18,3) NULL DEFAULT 0,
+    [Note] nvarchar(max) NULL,
+    [PayTreeID] bigint NULL DEFAULT 0,
+    [SortOrder] int NULL DEFAULT 0,
+    [TreeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblCustomerGroup] (
+    [CustomerGroupID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerEstehqaqDay] bigint NULL DEFAULT 0,
+    [CustomerGroupName] nvarchar(250) NULL,
+    [CustomerMaxMelsavel] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [FatoraAddSarNisba] decimal(18,3) NULL DEFAULT 0,
+    [FatoraSarType] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblCustomerGroupTree] (
+    [CustomerGroupID] bigint NULL DEFAULT 0,
+    [TreeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblDocEiada] (
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [DocNo] bigint NULL DEFAULT 0,
+    [EiadaNo] bigint NULL DEFAULT 0,
+    [EiadaTypeNo] bigint NULL DEFAULT 0,
+    [ItemID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblDoctor] (
+    [CallNisba] decimal(18,3) NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [DocCallNisba] decimal(18,3) NULL DEFAULT 0,
+    [DocName] nvarchar(250) NULL,
+    [DocNisba] nvarchar(250) NULL,
+    [DocNo] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EiadaNo] bigint NULL DEFAULT 0,
+    [MorajaDay] bigint NULL DEFAULT 0,
+    [PriceExamNo] decimal(18,3) NULL DEFAULT 0,
+    [PriceNo] decimal(18,3) NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [Takhasos] nvarchar(250) NULL,
+    [TreeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblDoctorEncounter] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AssessmentSummary] nvarchar(250) NULL,
+    [ChiefComplaint] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DocNo] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EiadaNo] bigint NULL DEFAULT 0,
+    [EiadaTypeNo] bigint NULL DEFAULT 0,
+    [EncounterDate] datetime NULL,
+    [EncounterTime] datetime NULL,
+    [EncounterType] bigint NULL DEFAULT 0,
+    [EnterNo] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [FollowUpDate] datetime NULL,
+    [IsCompleted] bit NULL DEFAULT 0,
+    [ObjectiveSummary] nvarchar(250) NULL,
+    [ParentEncounterID] bigint NULL DEFAULT 0,
+    [PatientInstructions] nvarchar(250) NULL,
+    [PlanSummary] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SickNo] bigint NULL DEFAULT 0,
+    [SignedDate] datetime NULL,
+    [SignedTime] datetime NULL,
+    [SignedUser] nvarchar(250) NULL,
+    [SubjectiveSummary] nvarchar(250) NULL,
+    [VersionNo] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblDoctorEncounterDiagnosis] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [DiagnosisText] nvarchar(max) NULL,
+    [EncounterID] bigint NULL DEFAULT 0,
+    [IsPrimary] bit NULL DEFAULT 0,
+    [SequenceNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblDoctorEncounterFieldValue] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EncounterID] bigint NULL DEFAULT 0,
+    [FieldKey] nvarchar(250) NULL,
+    [FormID] bigint NULL DEFAULT 0,
+    [FormVersionNo] nvarchar(250) NULL,
+    [RepeatIndex] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [ValueDate] datetime NULL,
+    [ValueNumber] decimal(18,3) NULL DEFAULT 0,
+    [ValueText] nvarchar(max) NULL,
+    [ValueType] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblDocType] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [DocType] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblDocumentClassificationSession] (
+    [Del] int NULL DEFAULT 0,
+    [ExpiresUtc] datetime2 NULL,
+    [MaxLevel] bigint NULL DEFAULT 0,
+    [PermissionGeneration] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SessionID] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblDocumentClassificationShareOrigin] (
+    [CloudArmedUtc] datetime NULL,
+    [OriginID] bigint NULL DEFAULT 0,
+    [Secret] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblDocumentClassificationSnapshotState] (
+    [Generation] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblDocumentLink] (
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [LinkID] bigint NULL DEFAULT 0,
+    [LinkKind] bigint NULL DEFAULT 0,
+    [Origin] nvarchar(250) NULL,
+    [Qty] decimal(18,3) NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SourceDocType] bigint NULL DEFAULT 0,
+    [SourceFatoraID] bigint NULL DEFAULT 0,
+    [SourceLineID] bigint NULL DEFAULT 0,
+    [TargetDocType] bigint NULL DEFAULT 0,
+    [TargetFatoraID] bigint NULL DEFAULT 0,
+    [TargetLineID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblDocumentType] (
+    [DocumentType] bigint NULL DEFAULT 0,
+    [DocumentTypeName] nvarchar(250) NULL,
+    [TblNoName] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblEiada] (
+    [EiadaNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AllDocExam] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EiadaName] nvarchar(250) NULL,
+    [EiadaTypeNo] bigint NULL DEFAULT 0,
+    [MostatmerNisba] decimal(18,3) NULL DEFAULT 0,
+    [MostatmerNum] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [StoreID] bigint NULL DEFAULT 0,
+    [TreeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblEiadaType] (
+    [EiadaTypeNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EiadaTypeName] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [TreeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblEsal] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BranchID] bigint NULL DEFAULT 0,
+    [CurrCost_da] decimal(18,3) NULL DEFAULT 0,
+    [CurrCost_ma] decimal(18,3) NULL DEFAULT 0,
+    [CurrEsalAlkhasm] nvarchar(250) NULL,
+    [CurrEsalAlQema] nvarchar(250) NULL,
+    [CurrEsalAlQema_da] nvarchar(250) NULL,
+    [CurrEsalAlQema_ma] nvarchar(250) NULL,
+    [CurrID] bigint NULL DEFAULT 0,
+    [CurrID_da] bigint NULL DEFAULT 0,
+    [CurrID_ma] bigint NULL DEFAULT 0,
+    [CurrSarf] decimal(18,3) NULL DEFAULT 0,
+    [CurrSarf_da] decimal(18,3) NULL DEFAULT 0,
+    [CurrSarf_ma] decimal(18,3) NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [DocumentClassification] tinyint NULL DEFAULT 0,
+    [DocumentDate] datetime NULL,
+    [DocumentNo] nvarchar(200) NULL,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [DocumentWait] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EsalAlkhasm] nvarchar(250) NULL,
+    [EsalAlQema] nvarchar(250) NULL,
+    [EsalAlQema_da] nvarchar(250) NULL,
+    [EsalAlQema_ma] nvarchar(250) NULL,
+    [EsalID] bigint NULL DEFAULT 0,
+    [EsalNote] nvarchar(max) NULL,
+    [EsalPrinted] nvarchar(250) NULL,
+    [EsalSarfTypeWelvezoDriver] decimal(18,3) NULL DEFAULT 0,
+    [EsalSarfWelvezoDriver] decimal(18,3) NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [FatoraMasrofID] bigint NULL DEFAULT 0,
+    [FatoraType] bigint NULL DEFAULT 0,
+    [GarmetraAmalID] bigint NULL DEFAULT 0,
+    [IsReEnterQema_ma] bit NULL DEFAULT 0,
+    [ItemID] bigint NULL DEFAULT 0,
+    [KeyId] bigint NULL DEFAULT 0,
+    [OfflineRef] nvarchar(250) NULL,
+    [OldDa] nvarchar(250) NULL,
+    [OldMa] nvarchar(250) NULL,
+    [ProjectID] bigint NULL DEFAULT 0,
+    [ProjectItemID] bigint NULL DEFAULT 0,
+    [QaidID] bigint NULL DEFAULT 0,
+    [ReminderDate] datetime NULL,
+    [ReminderNote] nvarchar(max) NULL,
+    [ReminderTime] datetime NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [ShiftID] bigint NULL DEFAULT 0,
+    [SumCurrCost_da] decimal(18,3) NULL DEFAULT 0,
+    [SumCurrCost_ma] decimal(18,3) NULL DEFAULT 0,
+    [TreeCostID] bigint NULL DEFAULT 0,
+    [TreeCostID_da] bigint NULL DEFAULT 0,
+    [TreeCostID_ma] bigint NULL DEFAULT 0,
+    [TreeID_Customer] bigint NULL DEFAULT 0,
+    [TreeID_da] bigint NULL DEFAULT 0,
+    [TreeID_ma] bigint NULL DEFAULT 0,
+    [TreeName_da] nvarchar(250) NULL,
+    [WelvezoDriverID] bigint NULL DEFAULT 0,
+    [WelvezoNaqlCityID] bigint NULL DEFAULT 0,
+    [WelvezoNaqlListID] bigint NULL DEFAULT 0,
+    [WelvezoReturnQaidID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblEsalAndFatora] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EsalDocumentType] bigint NULL DEFAULT 0,
+    [EsalID] bigint NULL DEFAULT 0,
+    [FatoraDocumentType] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblEwa] (
+    [AlqesmName] nvarchar(250) NULL,
+    [BedNo] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [DocNo] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EiadaNo] bigint NULL DEFAULT 0,
+    [EiadaTypeNo] bigint NULL DEFAULT 0,
+    [EnterDate] datetime NULL,
+    [EnterNo] bigint NULL DEFAULT 0,
+    [EnterTime] datetime NULL,
+    [ExitDate] datetime NULL,
+    [ExitTime] datetime NULL,
+    [FileExit] nvarchar(250) NULL,
+    [ItemID] bigint NULL DEFAULT 0,
+    [Note] nvarchar(max) NULL,
+    [RoomChargeUnit] nvarchar(250) NULL,
+    [RoomInvoiceDays] bigint NULL DEFAULT 0,
+    [RoomInvoiceDocumentType] bigint NULL DEFAULT 0,
+    [RoomInvoiceID] bigint NULL DEFAULT 0,
+    [RoomNo] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SickNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblFatora] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BillState] bigint NULL DEFAULT 0,
+    [BranchID] bigint NULL DEFAULT 0,
+    [BranchKey] nvarchar(250) NULL,
+    [CheckInDate] bit NULL DEFAULT 0,
+    [CheckOutDate] bit NULL DEFAULT 0,
+    [CompanyID] bigint NULL DEFAULT 0,
+    [CurrFatoraAlbaqy] nvarchar(250) NULL,
+    [CurrFatoraAlkhasm] nvarchar(250) NULL,
+    [CurrFatoraAlmadfo] nvarchar(250) NULL,
+    [CurrFatoraAlmadfoCard] nvarchar(250) NULL,
+    [CurrFatoraAlsafy] nvarchar(250) NULL,
+    [CurrFatoraTotal] decimal(18,3) NULL DEFAULT 0,
+    [CurrID] bigint NULL DEFAULT 0,
+    [CurrSarf] decimal(18,3) NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [Discount] decimal(18,3) NULL DEFAULT 0,
+    [Docs] nvarchar(250) NULL,
+    [DocumentClassification] tinyint NULL DEFAULT 0,
+    [DocumentDate] datetime NULL,
+    [DocumentDateSadad] nvarchar(250) NULL,
+    [DocumentDateTaslem] nvarchar(250) NULL,
+    [DocumentID] bigint NULL DEFAULT 0,
+    [DocumentNo] nvarchar(200) NULL,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [DocumentWait] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EsalID] bigint NULL DEFAULT 0,
+    [EstehqaqDate] datetime NULL,
+    [EstelamType] bigint NULL DEFAULT 0,
+    [ExpectedDate] datetime NULL,
+    [ExpenseAllocationMode] bigint NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
+    [FatoraAlbaqy] nvarchar(250) NULL,
+    [FatoraAlkhasm] nvarchar(250) NULL,
+    [FatoraAlmadfo] nvarchar(250) NULL,
+    [FatoraAlmadfoCard] nvarchar(250) NULL,
+    [FatoraAlsafy] nvarchar(250) NULL,
+    [FatoraBusy] nvarchar(250) NULL,
+    [FatoraBusyHost] nvarchar(250) NULL,
+    [FatoraBusyUntil] nvarchar(250) NULL,
+    [FatoraBusyUser] nvarchar(250) NULL,
+    [FatoraDetailsNote] nvarchar(max) NULL,
+    [FatoraDocumentType] bigint NULL DEFAULT 0,
+    [FatoraGarmetraDocumentType] bigint NULL DEFAULT 0,
+    [FatoraGarmetraPayShraID] bigint NULL DEFAULT 0,
+    [FatoraGridNote] nvarchar(max) NULL,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [FatoraNote] nvarchar(max) NULL,
+    [FatoraPayShraID] bigint NULL DEFAULT 0,
+    [FatoraPrinted] nvarchar(250) NULL,
+    [FatoraTotal] decimal(18,3) NULL DEFAULT 0,
+    [FatoraType] bigint NULL DEFAULT 0,
+    [FinancialTxnID] bigint NULL DEFAULT 0,
+    [FromStoreID] bigint NULL DEFAULT 0,
+    [FromTreeCostID] bigint NULL DEFAULT 0,
+    [FulfilState] bigint NULL DEFAULT 0,
+    [GarmetraAmalHarakaType] bigint NULL DEFAULT 0,
+    [GarmetraAmalID] bigint NULL DEFAULT 0,
+    [HajezDocumentType] bigint NULL DEFAULT 0,
+    [HajezID] bigint NULL DEFAULT 0,
+    [HasMarbleDetails] bit NULL DEFAULT 0,
+    [HeaderStoreID] bigint NULL DEFAULT 0,
+    [KeyId] bigint NULL DEFAULT 0,
+    [ManufacturingBatchVersion] nvarchar(250) NULL,
+    [Net] nvarchar(250) NULL,
+    [Note] nvarchar(max) NULL,
+    [OfflineRef] nvarchar(250) NULL,
+    [OrderClosedBy] nvarchar(250) NULL,
+    [OrderPathID] bigint NULL DEFAULT 0,
+    [OrderState] bigint NULL DEFAULT 0,
+    [Paid] decimal(18,3) NULL DEFAULT 0,
+    [ProjectID] bigint NULL DEFAULT 0,
+    [ProjectItemID] bigint NULL DEFAULT 0,
+    [QaidID] bigint NULL DEFAULT 0,
+    [RealCheckOutDate] datetime NULL,
+    [Remaining] nvarchar(250) NULL,
+    [RolloverID] bigint NULL DEFAULT 0,
+    [RoomID] bigint NULL DEFAULT 0,
+    [RoomStatus] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [Sheet] nvarchar(250) NULL,
+    [SheetID] bigint NULL DEFAULT 0,
+    [ShiftID] bigint NULL DEFAULT 0,
+    [ShippingComID] bigint NULL DEFAULT 0,
+    [SourcePrescriptionID] bigint NULL DEFAULT 0,
+    [StoreID] bigint NULL DEFAULT 0,
+    [ToStoreID] bigint NULL DEFAULT 0,
+    [Total] decimal(18,3) NULL DEFAULT 0,
+    [ToTreeCostID] bigint NULL DEFAULT 0,
+    [TreeCostID] bigint NULL DEFAULT 0,
+    [TreeID] bigint NULL DEFAULT 0,
+    [TreeID_2] bigint NULL DEFAULT 0,
+    [TreeID_Card] bigint NULL DEFAULT 0,
+    [TreeID_Khazena] bigint NULL DEFAULT 0,
+    [TreeID_Mandob] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0,
+    [VarianceAwaiting] nvarchar(250) NULL,
+    [Wait] nvarchar(250) NULL,
+    [Waiting] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblFatoraCostSource] (
+    [BaseAmount] decimal(18,3) NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [SourceDocumentID] bigint NULL DEFAULT 0,
+    [SourceDocumentType] bigint NULL DEFAULT 0,
+    [SourceKind] nvarchar(50) NULL,
+    [SourceLineID] bigint NULL DEFAULT 0,
+    [SourceQaidID] bigint NULL DEFAULT 0,
+    [SourceTreeCostID] bigint NULL DEFAULT 0,
+    [SourceTreeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblFatoraExpense] (
+    [Credit] decimal(18,3) NULL DEFAULT 0,
+    [CurrCredit] decimal(18,3) NULL DEFAULT 0,
+    [CurrID] bigint NULL DEFAULT 0,
+    [CurrSarf] decimal(18,3) NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [ExpenseID] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [Latin1_General_100_BIN2] nvarchar(250) NULL,
+    [Note] nvarchar(max) NULL,
+    [RowVersion] nvarchar(250) NULL,
+    [SortOrder] int NULL DEFAULT 0,
+    [SourceProductID] bigint NULL DEFAULT 0,
+    [TemplateExpenseID] bigint NULL DEFAULT 0,
+    [TreeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblFatoraHaraka] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Aladad] nvarchar(250) NULL,
+    [Alard] nvarchar(250) NULL,
+    [Alertefa] nvarchar(250) NULL,
+    [Alhozma] nvarchar(250) NULL,
+    [Almadfo] nvarchar(250) NULL,
+    [AltahmelQema] nvarchar(250) NULL,
+    [Altol] nvarchar(250) NULL,
+    [BarcodeID] bit NULL DEFAULT 0,
+    [BranchID] bigint NULL DEFAULT 0,
+    [CarIDNo] nvarchar(250) NULL,
+    [CostAllocationPercent] decimal(18,3) NULL DEFAULT 0,
+    [CostBeforeExpenses] decimal(18,3) NULL DEFAULT 0,
+    [CurrID] bigint NULL DEFAULT 0,
+    [CurrSar] decimal(18,3) NULL DEFAULT 0,
+    [CurrSarf] decimal(18,3) NULL DEFAULT 0,
+    [CysarexBarcode] nvarchar(250) NULL,
+    [CysarexBarcodeID] nvarchar(250) NULL,
+    [DocNo] bigint NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [DocumentWait] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EiadaNo] bigint NULL DEFAULT 0,
+    [EiadaTypeNo] bigint NULL DEFAULT 0,
+    [ExpectedDate] datetime NULL,
+    [ExpenseAllocated] nvarchar(250) NULL,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [FatoraKmia] decimal(18,3) NULL DEFAULT 0,
+    [GarmetraAmalID] bigint NULL DEFAULT 0,
+    [GiftOfIDNumber] bigint NULL DEFAULT 0,
+    [HideRow] bit NULL DEFAULT 0,
+    [HospitalInfo] nvarchar(250) NULL,
+    [InventoryCostTotal] decimal(18,3) NULL DEFAULT 0,
+    [IsEntajRow] bit NULL DEFAULT 0,
+    [ItemAledafat] nvarchar(250) NULL,
+    [ItemAlKhasm] decimal(18,3) NULL DEFAULT 0,
+    [ItemBayan] nvarchar(250) NULL,
+    [ItemCost] decimal(21,6) NULL DEFAULT 0,
+    [ItemID] bigint NULL DEFAULT 0,
+    [ItemName] nvarchar(max) NULL,
+    [JardCalcVersion] bigint NULL DEFAULT 0,
+    [KhedmaDate] datetime NULL,
+    [Kmia] nvarchar(250) NULL,
+    [KmiaJard] decimal(18,3) NULL DEFAULT 0,
+    [KmiaPay] bigint NULL DEFAULT 0,
+    [KmiaShra] nvarchar(250) NULL,
+    [LabMahlolNo] bigint NULL DEFAULT 0,
+    [LabResult] nvarchar(250) NULL,
+    [LineIndex] bigint NULL DEFAULT 0,
+    [ManualExpenseAllocation] nvarchar(250) NULL,
+    [MarbleGroupID] bigint NULL DEFAULT 0,
+    [MarbleUnitName] nvarchar(250) NULL,
+    [MaxUnitKmia] nvarchar(250) NULL,
+    [MedicalServiceID] uniqueidentifier NULL,
+    [MontajItemNisba] decimal(18,3) NULL DEFAULT 0,
+    [Note] nvarchar(max) NULL,
+    [Printed] nvarchar(250) NULL,
+    [ProjectID] bigint NULL DEFAULT 0,
+    [ProjectItemID] bigint NULL DEFAULT 0,
+    [QaidID] bigint NULL DEFAULT 0,
+    [READCOMMITTED] nvarchar(250) NULL,
+    [RecNote] nvarchar(max) NULL,
+    [Sar] decimal(18,3) NULL DEFAULT 0,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SilaLineOrder] bigint NULL DEFAULT 0,
+    [SlahiaDate] date NULL,
+    [StoreID] bigint NULL DEFAULT 0,
+    [StoreName] nvarchar(max) NULL,
+    [SumAlmadfo] nvarchar(250) NULL,
+    [TreeCostID] bigint NULL DEFAULT 0,
+    [UnitID] bigint NULL DEFAULT 0,
+    [UnitKmia] decimal(18,3) NULL DEFAULT 0,
+    [VelratoLineOrder] bigint NULL DEFAULT 0,
+    [WasteOfIDNumber] bigint NULL DEFAULT 0,
+    [WastePercent] decimal(18,3) NULL DEFAULT 0,
+    [WorkspaceMovement] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblFatoraNisba] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [FatoraHarakaID] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [ItemID] bigint NULL DEFAULT 0,
+    [ItemNisbaID] bigint NULL DEFAULT 0,
+    [NisbaNote] nvarchar(max) NULL,
+    [NisbaQema] decimal(18,3) NULL DEFAULT 0,
+    [OldID] bigint NULL DEFAULT 0,
+    [TreeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblFinancialTxn] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BranchID] bigint NULL DEFAULT 0,
+    [CurrID] bigint NULL DEFAULT 0,
+    [CurrSarf] decimal(18,3) NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [DocumentClassification] tinyint NULL DEFAULT 0,
+    [DocumentDate] datetime NULL,
+    [DocumentNo] nvarchar(200) NULL,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [DocumentWait] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
+    [FinancialTxnID] bigint NULL DEFAULT 0,
+    [HeaderTreeCostID] bigint NULL DEFAULT 0,
+    [HeaderTreeID] bigint NULL DEFAULT 0,
+    [KeyId] bigint NULL DEFAULT 0,
+    [Note] nvarchar(max) NULL,
+    [ProjectID] bigint NULL DEFAULT 0,
+    [ProjectItemID] bigint NULL DEFAULT 0,
+    [QaidID] bigint NULL DEFAULT 0,
+    [ReminderDate] datetime NULL,
+    [ReminderLeadMinutes] bigint NULL DEFAULT 0,
+    [ReminderNote] nvarchar(max) NULL,
+    [ReminderOpenedDate] datetime NULL,
+    [ReminderTime] datetime NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveToken] nvarchar(250) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [ShiftID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblFingerPrint] (
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SickNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblGarmetraAmal] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [DocumentClassification] tinyint NULL DEFAULT 0,
+    [DocumentDate] datetime NULL,
+    [DocumentNo] nvarchar(200) NULL,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EntajLine] nvarchar(250) NULL,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [FatoraType] bigint NULL DEFAULT 0,
+    [GarmetraAmalCost] decimal(18,3) NULL DEFAULT 0,
+    [GarmetraAmalDateClose] nvarchar(250) NULL,
+    [GarmetraAmalDateFinish] nvarchar(250) NULL,
+    [GarmetraAmalID] bigint NULL DEFAULT 0,
+    [GarmetraAmalName] nvarchar(250) NULL,
+    [GarmetraAmalState] bigint NULL DEFAULT 0,
+    [GarmetraAmalTasnef] nvarchar(250) NULL,
+    [GarmetraAmalType] bigint NULL DEFAULT 0,
+    [ItemID] bigint NULL DEFAULT 0,
+    [OrderFatoraID] bigint NULL DEFAULT 0,
+    [OrderSheetID] bigint NULL DEFAULT 0,
+    [ProjectID] bigint NULL DEFAULT 0,
+    [ProjectItemID] bigint NULL DEFAULT 0,
+    [QaidID_GarmetraAmalClose] bigint NULL DEFAULT 0,
+    [QaidID_GarmetraAmalCost] bigint NULL DEFAULT 0,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [StoreID] bigint NULL DEFAULT 0,
+    [TreeCostID] bigint NULL DEFAULT 0,
+    [TreeID] bigint NULL DEFAULT 0,
+    [UnitID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblGarmetraAmalAndTree] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AmalNote] nvarchar(max) NULL,
+    [AmalQema] nvarchar(250) NULL,
+    [AmalTreeID] bigint NULL DEFAULT 0,
+    [GarmetraAmalID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblGeneralArchiveAcl] (
+    [FolderID] bigint NULL DEFAULT 0,
+    [GroupNo] bigint NULL DEFAULT 0,
+    [Rights] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblGeneralArchiveFile] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [DocumentID] bigint NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [FileGroup] nvarchar(250) NULL,
+    [FileName] nvarchar(250) NULL,
+    [FileType] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblGeneralArchiveFolder] (
+    [FolderID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [InheritPermissions] nvarchar(250) NULL,
+    [Name] nvarchar(250) NULL,
+    [ParentID] bigint NULL DEFAULT 0,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblGroupAndSheet] (
+    [DocumentType] bigint NULL DEFAULT 0,
+    [GroupNo] bigint NULL DEFAULT 0,
+    [SheetID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblHospitalTemplateMap] (
+    [TargetID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EntityType] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SourceKey] nvarchar(250) NULL,
+    [TemplateKey] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblHospitalTemplateState] (
+    [BaseReady] bit NULL DEFAULT 0,
+    [CatalogReady] bit NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SourceSha256] nvarchar(250) NULL,
+    [TemplateKey] nvarchar(250) NULL,
+    [TemplateVersion] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblInfo] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Adress] nvarchar(max) NULL,
+    [ClientName] nvarchar(250) NULL,
+    [ImagePath] nvarchar(250) NULL,
+    [SubTitel] nvarchar(250) NULL,
+    [Titel] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblInventoryEffectiveMovementLink] (
+    [Accepted] nvarchar(250) NULL,
+    [EffectiveDate] datetime NULL,
+    [EffectiveMovementLinkID] bigint NULL DEFAULT 0,
+    [EventKind] bigint NULL DEFAULT 0,
+    [NativeDocumentType] bigint NULL DEFAULT 0,
+    [NativeFatoraID] bigint NULL DEFAULT 0,
+    [NativeMovementID] bigint NULL DEFAULT 0,
+    [NativeQaidID] bigint NULL DEFAULT 0,
+    [NominalDate] datetime NULL,
+    [OriginDocumentType] bigint NULL DEFAULT 0,
+    [OriginFatoraID] bigint NULL DEFAULT 0,
+    [RecordedBy] nvarchar(250) NULL,
+    [SheetID] bigint NULL DEFAULT 0,
+    [SourceDocumentType] bigint NULL DEFAULT 0,
+    [SourceFatoraID] bigint NULL DEFAULT 0,
+    [SourceJardSessionLineID] bigint NULL DEFAULT 0,
+    [SourceMovementID] bigint NULL DEFAULT 0,
+    [SourceRevision] nvarchar(250) NULL,
+    [ValueDirection] decimal(18,3) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblInvoiceAdmissionLink] (
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EnterNo] bigint NULL DEFAULT 0,
+    [EwaID] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblInvoiceJournalCostLeg] (
+    [DocumentType] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [JournalLineID] bigint NULL DEFAULT 0,
+    [OutputLineID] bigint NULL DEFAULT 0,
+    [QaidID] bigint NULL DEFAULT 0,
+    [Role] nvarchar(250) NULL,
+    [SourceKind] nvarchar(50) NULL,
+    [SourceLineID] bigint NULL DEFAULT 0,
+    [StoreID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblInvoicePaymentPreference] (
+    [CardAccountID] bigint NULL DEFAULT 0,
+    [CardAmount] decimal(18,3) NULL DEFAULT 0,
+    [CashAmount] decimal(18,3) NULL DEFAULT 0,
+    [CurrencyID] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [NetAmount] decimal(18,3) NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [ShowPaymentForm] bit NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblItem] (
+    [ItemID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Attribute] nvarchar(250) NULL,
+    [Balance] decimal(18,3) NULL DEFAULT 0,
+    [Bytes] varbinary(max) NULL,
+    [CarHajez] nvarchar(250) NULL,
+    [CarHajezDate] datetime NULL,
+    [CarHajezName] nvarchar(250) NULL,
+    [CarIDNo] nvarchar(250) NULL,
+    [CarSale] nvarchar(250) NULL,
+    [CarSaleDate] datetime NULL,
+    [CarSaleName] nvarchar(250) NULL,
+    [CarStore] nvarchar(250) NULL,
+    [CarStoreDate] datetime NULL,
+    [CarStoreName] nvarchar(250) NULL,
+    [CarYearMade] nvarchar(250) NULL,
+    [CategoryID] bigint NULL DEFAULT 0,
+    [Col5] nvarchar(250) NULL,
+    [CollapsedName] nvarchar(250) NULL,
+    [DefultItemBarcode] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EiadaNo] bigint NULL DEFAULT 0,
+    [ExamNo] bigint NULL DEFAULT 0,
+    [HideItem] bit NULL DEFAULT 0,
+    [IsKashf] bit NULL DEFAULT 0,
+    [IsMorajaa] bit NULL DEFAULT 0,
+    [IsRoom] bit NULL DEFAULT 0,
+    [ItemAltasnef] nvarchar(250) NULL,
+    [ItemAlwasf] nvarchar(max) NULL,
+    [ItemBarcode] nvarchar(250) NULL,
+    [ItemBarPrinter] nvarchar(250) NULL,
+    [ItemCategoryID] bigint NULL DEFAULT 0,
+    [ItemClassificationID] bigint NULL DEFAULT 0,
+    [ItemCode] nvarchar(50) NULL,
+    [ItemCost] decimal(21,6) NULL DEFAULT 0,
+    [ItemCurrID] bigint NULL DEFAULT 0,
+    [ItemFilterClassificationID] bigint NULL DEFAULT 0,
+    [ItemFilterGroupID] bigint NULL DEFAULT 0,
+    [ItemForma] nvarchar(250) NULL,
+    [ItemFullName] nvarchar(250) NULL,
+    [ItemGroup] nvarchar(250) NULL,
+    [ItemGroupID] bigint NULL DEFAULT 0,
+    [ItemHasSerialNumber] nvarchar(250) NULL,
+    [ItemHasSlahia] nvarchar(250) NULL,
+    [ItemImage] varbinary(max) NULL,
+    [ItemKham1] nvarchar(250) NULL,
+    [ItemKham1Wazn] decimal(18,3) NULL DEFAULT 0,
+    [ItemKham2] nvarchar(250) NULL,
+    [ItemKham2Wazn] decimal(18,3) NULL DEFAULT 0,
+    [ItemKham3] nvarchar(250) NULL,
+    [ItemKham3Wazn] decimal(18,3) NULL DEFAULT 0,
+    [ItemKlasheh] nvarchar(250) NULL,
+    [ItemMelsavel] nvarchar(250) NULL,
+    [ItemMelsavelLow] nvarchar(250) NULL,
+    [ItemName] nvarchar(max) NULL,
+    [ItemNo] bigint NULL DEFAULT 0,
+    [ItemNote] nvarchar(max) NULL,
+    [ItemOnPay] nvarchar(250) NULL,
+    [ItemSar] decimal(18,3) NULL DEFAULT 0,
+    [ItemSarJ] decimal(18,3) NULL DEFAULT 0,
+    [ItemSarJJ] decimal(18,3) NULL DEFAULT 0,
+    [ItemSecondName] nvarchar(250) NULL,
+    [ItemStopHaraka] nvarchar(250) NULL,
+    [ItemStopPay] nvarchar(250) NULL,
+    [ItemTalabyaPrinter] nvarchar(250) NULL,
+    [ItemType] bigint NULL DEFAULT 0,
+    [ItemWarning] nvarchar(250) NULL,
+    [KeyName] nvarchar(250) NULL,
+    [LabMahlolNo] bigint NULL DEFAULT 0,
+    [MarbleWastePercent] decimal(18,3) NULL DEFAULT 0,
+    [MontajColor1] nvarchar(250) NULL,
+    [MontajColor2] nvarchar(250) NULL,
+    [MontajColor3] nvarchar(250) NULL,
+    [MontajColor4] nvarchar(250) NULL,
+    [MontajColor5] nvarchar(250) NULL,
+    [Name] nvarchar(250) NULL,
+    [Number] bigint NULL DEFAULT 0,
+    [OPTIMIZE] nvarchar(250) NULL,
+    [ParentName] nvarchar(250) NULL,
+    [RoomCount] bigint NULL DEFAULT 0,
+    [RoomFloor] nvarchar(250) NULL,
+    [RoomNo] bigint NULL DEFAULT 0,
+    [RoomStatus] nvarchar(250) NULL,
+    [RoomType] bigint NULL DEFAULT 0,
+    [SmartDeviceID] bigint NULL DEFAULT 0,
+    [SortOrder] int NULL DEFAULT 0,
+    [Stock] nvarchar(250) NULL,
+    [TreeID] bigint NULL DEFAULT 0,
+    [UnitID] bigint NULL DEFAULT 0,
+    [UNKNOWN] nvarchar(250) NULL,
+    [Value] decimal(18,3) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblItemGift] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ItemID] bigint NULL DEFAULT 0,
+    [ItemIDGift] nvarchar(250) NULL,
+    [ItemKmiaGift] nvarchar(250) NULL,
+    [ItemKmiaToGift] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblItemGroupAndSheet] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ItemGroup] nvarchar(250) NULL,
+    [ItemGroupID] bigint NULL DEFAULT 0,
+    [SheetID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblItemImportLedger] (
+    [EntityType] bigint NULL DEFAULT 0,
+    [ImportBatchKey] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblItemShortcutButton] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ButtonColor] nvarchar(250) NULL,
+    [Caption] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [DisplayOrder] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [ItemID] bigint NULL DEFAULT 0,
+    [PageID] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblItemShortcutPage] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [DisplayOrder] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [IconKey] nvarchar(250) NULL,
+    [PageColor] nvarchar(250) NULL,
+    [PageName] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SheetID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblKhedma] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Advice] nvarchar(250) NULL,
+    [Alkhasm] nvarchar(250) NULL,
+    [Alsafy] nvarchar(250) NULL,
+    [ChCompany] bit NULL DEFAULT 0,
+    [ChPrivate] bit NULL DEFAULT 0,
+    [ComNo] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [DocNo] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EiadaNo] bigint NULL DEFAULT 0,
+    [EnterNo] bigint NULL DEFAULT 0,
+    [EsalNo] bigint NULL DEFAULT 0,
+    [Examination] nvarchar(250) NULL,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [FatoraInfo] nvarchar(250) NULL,
+    [FatoraNote] nvarchar(max) NULL,
+    [HospitalCardAmount] decimal(18,3) NULL DEFAULT 0,
+    [HospitalCardTreeID] bigint NULL DEFAULT 0,
+    [HospitalCashAmount] decimal(18,3) NULL DEFAULT 0,
+    [MainComplain] nvarchar(250) NULL,
+    [Note] nvarchar(max) NULL,
+    [PatientHistory] nvarchar(250) NULL,
+    [PayMethod] nvarchar(250) NULL,
+    [Prescription] nvarchar(250) NULL,
+    [QaidID] bigint NULL DEFAULT 0,
+    [RequestedDate] datetime NULL,
+    [RoomChargeEnterNo] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [ShiftID] bigint NULL DEFAULT 0,
+    [SickNo] bigint NULL DEFAULT 0,
+    [SourceEncounterID] bigint NULL DEFAULT 0,
+    [Total] decimal(18,3) NULL DEFAULT 0,
+    [TotalAlmadfo] decimal(18,3) NULL DEFAULT 0,
+    [UltraSound] nvarchar(250) NULL,
+    [UserName] nvarchar(250) NULL,
+    [VisitDon] nvarchar(250) NULL,
+    [VisitFatra] nvarchar(250) NULL,
+    [VisitNo] bigint NULL DEFAULT 0,
+    [VisitType] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblLabAssayProfile] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [InstrumentID] bigint NULL DEFAULT 0,
+    [IsActive] bit NULL DEFAULT 0,
+    [MethodName] nvarchar(250) NULL,
+    [ProfileName] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SpecimenType] bigint NULL DEFAULT 0,
+    [TemplateFieldID] bigint NULL DEFAULT 0,
+    [UnitLabel] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblLabDeviceCodeMap] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DecimalPlaces] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [DeviceCode] nvarchar(250) NULL,
+    [DeviceName] nvarchar(250) NULL,
+    [DeviceUnit] nvarchar(250) NULL,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [InstrumentID] bigint NULL DEFAULT 0,
+    [IsActive] bit NULL DEFAULT 0,
+    [LastSeenAt] datetime NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [TemplateFieldID] bigint NULL DEFAULT 0,
+    [UnitFactor] decimal(18,3) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblLabDeviceMessage] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ErrorText] nvarchar(max) NULL,
+    [HostMachine] nvarchar(250) NULL,
+    [InstrumentID] bigint NULL DEFAULT 0,
+    [MessageControlID] bigint NULL DEFAULT 0,
+    [MessageType] bigint NULL DEFAULT 0,
+    [ParsedAt] datetime NULL,
+    [Preview] nvarchar(250) NULL,
+    [ProcessingID] bigint NULL DEFAULT 0,
+    [RawHash] nvarchar(250) NULL,
+    [RawText] nvarchar(max) NULL,
+    [ReceivedAt] datetime NULL,
+    [RemoteIp] nvarchar(250) NULL,
+    [SampleID] bigint NULL DEFAULT 0,
+    [TotalLength] decimal(18,3) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblLabDeviceResult] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AnalyzedAt] datetime NULL,
+    [AppliedReportID] bigint NULL DEFAULT 0,
+    [ConvertedValue] decimal(18,3) NULL DEFAULT 0,
+    [DeviceCode] nvarchar(250) NULL,
+    [DeviceName] nvarchar(250) NULL,
+    [FieldKey] nvarchar(250) NULL,
+    [FlagText] nvarchar(max) NULL,
+    [InstrumentID] bigint NULL DEFAULT 0,
+    [MedicalServiceID] uniqueidentifier NULL,
+    [MessageID] bigint NULL DEFAULT 0,
+    [RawUnit] nvarchar(250) NULL,
+    [RawValue] decimal(18,3) NULL DEFAULT 0,
+    [ReferenceText] nvarchar(max) NULL,
+    [ResolvedAt] datetime NULL,
+    [ResolvedBy] nvarchar(250) NULL,
+    [SpecimenID] bigint NULL DEFAULT 0,
+    [StatusReason] nvarchar(max) NULL,
+    [TargetUnit] nvarchar(250) NULL,
+    [TemplateFieldID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblLabExternalRequest] (
+    [RequestID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BirthDate] datetime NULL,
+    [CaseName] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EiadaNo] bigint NULL DEFAULT 0,
+    [Note] nvarchar(max) NULL,
+    [PostedQaidID] bigint NULL DEFAULT 0,
+    [RequestedDate] datetime NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [Sex] nvarchar(250) NULL,
+    [SickNo] bigint NULL DEFAULT 0,
+    [SourceEncounterID] bigint NULL DEFAULT 0,
+    [SupplierTreeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblLabInstrument] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CharsetName] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DeviceFamily] nvarchar(250) NULL,
+    [DeviceIp] nvarchar(250) NULL,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EiadaNo] bigint NULL DEFAULT 0,
+    [HostMachine] nvarchar(250) NULL,
+    [InstrumentName] nvarchar(250) NULL,
+    [IsActive] bit NULL DEFAULT 0,
+    [IsListening] bit NULL DEFAULT 0,
+    [LastMessageAt] datetime NULL,
+    [ListenPort] nvarchar(250) NULL,
+    [ModelName] nvarchar(250) NULL,
+    [Protocol] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SerialNumber] nvarchar(250) NULL,
+    [TotalCount] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblLabMahlol] (
+    [LabMahlolNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [LabMahlolName] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblLabNormalValue] (
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EiadaNo] bigint NULL DEFAULT 0,
+    [EiadaTypeNo] bigint NULL DEFAULT 0,
+    [ItemID] bigint NULL DEFAULT 0,
+    [LabMahlolNo] bigint NULL DEFAULT 0,
+    [LabNormalValue] decimal(18,3) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblLabProfileReference] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AgeFromDays] bigint NULL DEFAULT 0,
+    [AgeToDays] bigint NULL DEFAULT 0,
+    [CriticalHigh] nvarchar(250) NULL,
+    [CriticalLow] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [EffectiveFrom] nvarchar(250) NULL,
+    [EffectiveTo] nvarchar(250) NULL,
+    [ExpectedText] nvarchar(max) NULL,
+    [NumericHigh] nvarchar(250) NULL,
+    [NumericLow] nvarchar(250) NULL,
+    [ProfileID] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [Sex] nvarchar(250) NULL,
+    [SourceNote] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblLabQcRecord] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ControlName] nvarchar(250) NULL,
+    [Notes] nvarchar(max) NULL,
+    [ObservedText] nvarchar(max) NULL,
+    [Passed] nvarchar(250) NULL,
+    [ProfileID] bigint NULL DEFAULT 0,
+    [ReagentLotID] bigint NULL DEFAULT 0,
+    [RunAt] datetime NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [TargetText] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblLabReagentLot] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [ExpiryDate] datetime NULL,
+    [IsActive] bit NULL DEFAULT 0,
+    [LotNumber] bigint NULL DEFAULT 0,
+    [ProfileID] bigint NULL DEFAULT 0,
+    [ReagentName] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblLabReferenceRange] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AgeFrom] bigint NULL DEFAULT 0,
+    [AgeTo] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [ExpectedText] nvarchar(max) NULL,
+    [Method] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [Sex] nvarchar(250) NULL,
+    [TemplateFieldID] bigint NULL DEFAULT 0,
+    [UnitLabel] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblLabReportGroup] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [DisplayOrder] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [GroupKey] nvarchar(250) NULL,
+    [GroupName] nvarchar(250) NULL,
+    [IsActive] bit NULL DEFAULT 0,
+    [PrintNote] nvarchar(max) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblLabResultApproval] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ApprovedAt] datetime NULL,
+    [ApprovedBy] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [MedicalServiceID] uniqueidentifier NULL,
+    [Note] nvarchar(max) NULL,
+    [Origin] nvarchar(250) NULL,
+    [ReportID] bigint NULL DEFAULT 0,
+    [RevokedAt] datetime NULL,
+    [RevokedBy] nvarchar(250) NULL,
+    [RevokeReason] nvarchar(max) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblLabResultLineApproval] (
+    [ApprovedAt] datetime NULL,
+    [ApprovedBy] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [FieldKey] nvarchar(250) NULL,
+    [Origin] nvarchar(250) NULL,
+    [ReportID] bigint NULL DEFAULT 0,
+    [RevokedAt] datetime NULL,
+    [RevokedBy] nvarchar(250) NULL,
+    [RevokeReason] nvarchar(max) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [ValueID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblLabResultReport] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AccessionText] nvarchar(max) NULL,
+    [CorrectedFromID] bigint NULL DEFAULT 0,
+    [CorrectionReason] nvarchar(max) NULL,
+    [Del] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EnteredBy] nvarchar(250) NULL,
+    [MedicalServiceID] uniqueidentifier NULL,
+    [Method] nvarchar(250) NULL,
+    [NarrativeResult] nvarchar(250) NULL,
+    [PublishedAt] datetime NULL,
+    [ReportGroupName] nvarchar(250) NULL,
+    [ReportGroupNote] nvarchar(max) NULL,
+    [ReportGroupOrder] bigint NULL DEFAULT 0,
+    [ReportStatus] nvarchar(250) NULL,
+    [RevisionNo] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SpecimenID] bigint NULL DEFAULT 0,
+    [TemplateID] bigint NULL DEFAULT 0,
+    [TemplatePrintNote] nvarchar(max) NULL,
+    [TestDate] datetime NULL,
+    [TestNameSnapshot] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblLabResultTemplate] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [IsActive] bit NULL DEFAULT 0,
+    [PrintNote] nvarchar(max) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [TemplateKind] bigint NULL DEFAULT 0,
+    [TemplateName] nvarchar(250) NULL,
+    [TemplateTitle] nvarchar(250) NULL,
+    [TubeTypeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblLabResultTemplateField] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConfigOptions] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DisplayOrder] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EiadaName] nvarchar(250) NULL,
+    [ExamNo] bigint NULL DEFAULT 0,
+    [FieldKey] nvarchar(250) NULL,
+    [FieldKind] nvarchar(250) NULL,
+    [FieldLabel] nvarchar(250) NULL,
+    [FieldNames] nvarchar(250) NULL,
+    [GroupName] nvarchar(250) NULL,
+    [IsRequired] bit NULL DEFAULT 0,
+    [ItemCode] nvarchar(250) NULL,
+    [OldName] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [TemplateID] bigint NULL DEFAULT 0,
+    [TemplateTitle] nvarchar(250) NULL,
+    [UnitLabel] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblLabResultValue] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConfigOptions] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DisplayOrder] int NULL DEFAULT 0,
+    [ExpectedText] nvarchar(max) NULL,
+    [FieldKey] nvarchar(250) NULL,
+    [FieldKind] bigint NULL DEFAULT 0,
+    [FieldLabel] nvarchar(250) NULL,
+    [Filled] nvarchar(250) NULL,
+    [GroupName] nvarchar(250) NULL,
+    [InstrumentName] nvarchar(250) NULL,
+    [IsRequired] bit NULL DEFAULT 0,
+    [MethodName] nvarchar(250) NULL,
+    [ProfileID] bigint NULL DEFAULT 0,
+    [ReagentLotID] bigint NULL DEFAULT 0,
+    [ReagentLotName] nvarchar(250) NULL,
+    [ReferenceEditedAt] datetime NULL,
+    [ReferenceEditedBy] nvarchar(250) NULL,
+    [ReferenceIsOverride] nvarchar(250) NULL,
+    [ReferenceOriginalText] nvarchar(max) NULL,
+    [ReportID] bigint NULL DEFAULT 0,
+    [ResultFlag] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [TemplateFieldID] bigint NULL DEFAULT 0,
+    [UnitLabel] nvarchar(250) NULL,
+    [ValueText] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblLabServiceOrder] (
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [DisplayOrder] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [ItemID] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblLabServiceReportGroup] (
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [GroupID] bigint NULL DEFAULT 0,
+    [IsCustomized] bit NULL DEFAULT 0,
+    [ItemID] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblLabServiceTemplateMap] (
+    [TemplateID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [IDNumber] bigint NULL DEFAULT 0,
+    [ItemID] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblLabSpecimen] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AccessionNo] bigint NULL DEFAULT 0,
+    [AccessionText] nvarchar(max) NULL,
+    [CollectedAt] datetime NULL,
+    [DailyDate] datetime NULL,
+    [DailyNo] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EiadaNo] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [ReceivedAt] datetime NULL,
+    [RejectedAt] datetime NULL,
+    [RejectionReason] nvarchar(max) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SickNo] bigint NULL DEFAULT 0,
+    [SpecimenStatus] nvarchar(250) NULL,
+    [TubeIndex] bigint NULL DEFAULT 0,
+    [TubeName] nvarchar(250) NULL,
+    [TubeTypeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblLabSpecimenDayNo] (
+    [DailyDate] datetime NULL,
+    [Del] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EiadaNo] bigint NULL DEFAULT 0,
+    [LastNo] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblLabSpecimenService] (
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [MedicalServiceID] uniqueidentifier NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SpecimenID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblLabTubeType] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ColorName] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DisplayOrder] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [IsActive] bit NULL DEFAULT 0,
+    [LabelText] nvarchar(max) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [TubeKind] bigint NULL DEFAULT 0,
+    [TubeName] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblMainDeviceClaim] (
+    [ClaimedUtc] datetime NULL,
+    [DbNow] nvarchar(250) NULL,
+    [DeviceFingerprint] nvarchar(250) NULL,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [Generation] nvarchar(250) NULL,
+    [HostMode] nvarchar(250) NULL,
+    [Id] tinyint NULL DEFAULT 0,
+    [LastBackupState] bigint NULL DEFAULT 0,
+    [LastBackupUtc] datetime NULL,
+    [LastHeartbeatUtc] datetime NULL,
+    [LeaseUntilUtc] datetime NULL,
+    [LicenseKind] bigint NULL DEFAULT 0,
+    [MachineName] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(0) NULL,
+    [ServiceVersion] nvarchar(250) NULL,
+    [TableReady] bit NULL DEFAULT 0,
+    [TakeoverRequestedBy] nvarchar(250) NULL,
+    [TakeoverRequestedUtc] datetime NULL,
+    [WorkersJson] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblManufacturingBatch] (
+    [AllocationMode] bigint NULL DEFAULT 0,
+    [AnchorMovementID] bigint NULL DEFAULT 0,
+    [DiscountPercent] decimal(18,3) NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [RelativeValueAllocation] decimal(18,3) NULL DEFAULT 0,
+    [Version] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblManufacturingBatchContribution] (
+    [ActualBaseQuantity] decimal(18,3) NULL DEFAULT 0,
+    [ActualCost] decimal(18,3) NULL DEFAULT 0,
+    [ContributionID] bigint NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [OutputLineID] bigint NULL DEFAULT 0,
+    [Quantity] decimal(18,3) NULL DEFAULT 0,
+    [RawLineID] bigint NULL DEFAULT 0,
+    [RecipeLineID] bigint NULL DEFAULT 0,
+    [RecipeQuantity] decimal(18,3) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblManufacturingBatchExpenseOrigin] (
+    [Del] int NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [OutputLineID] bigint NULL DEFAULT 0,
+    [TemplateExpenseID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblManufacturingBatchOutput] (
+    [Del] int NULL DEFAULT 0,
+    [DirectMaterialCost] decimal(18,3) NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [EstimatedUnitPrice] decimal(18,3) NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [ManualOverheadAmount] decimal(18,3) NULL DEFAULT 0,
+    [OutputLineID] bigint NULL DEFAULT 0,
+    [OverheadPercent] decimal(18,3) NULL DEFAULT 0,
+    [RecipeLoaded] bigint NULL DEFAULT 0,
+    [SharedMaterialCost] decimal(18,3) NULL DEFAULT 0,
+    [SortOrder] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblManufacturingDemandLink] (
+    [Del] int NULL DEFAULT 0,
+    [DemandLinkID] bigint NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [IsCommitted] bit NULL DEFAULT 0,
+    [OutputLineID] bigint NULL DEFAULT 0,
+    [Quantity] decimal(18,3) NULL DEFAULT 0,
+    [SourceDocumentType] bigint NULL DEFAULT 0,
+    [SourceFatoraID] bigint NULL DEFAULT 0,
+    [SourceMovementID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblManufacturingDemandReturnMap] (
+    [Del] int NULL DEFAULT 0,
+    [Quantity] decimal(18,3) NULL DEFAULT 0,
+    [ReturnDocumentType] bigint NULL DEFAULT 0,
+    [ReturnFatoraID] bigint NULL DEFAULT 0,
+    [ReturnMapID] bigint NULL DEFAULT 0,
+    [ReturnMovementID] bigint NULL DEFAULT 0,
+    [SourceDocumentType] bigint NULL DEFAULT 0,
+    [SourceFatoraID] bigint NULL DEFAULT 0,
+    [SourceMovementID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblManufacturingReviewOccurrence] (
+    [OccurrenceID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreatedAt] datetime2 NULL,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [ReadAt] datetime NULL,
+    [ReasonCodes] nvarchar(250) NULL,
+    [RecipientDoneAt] datetime NULL,
+    [ReminderID] bigint NULL DEFAULT 0,
+    [RequestedBy] nvarchar(250) NULL,
+    [SourceRevision] nvarchar(250) NULL,
+    [TargetUserNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblManufacturingSourceRevision] (
+    [ChildDocumentType] bigint NULL DEFAULT 0,
+    [ChildFatoraID] bigint NULL DEFAULT 0,
+    [LogicalOrderMovementID] bigint NULL DEFAULT 0,
+    [ParentDocumentType] bigint NULL DEFAULT 0,
+    [ParentFatoraID] bigint NULL DEFAULT 0,
+    [RevisionID] uniqueidentifier NULL,
+    [RootDocumentType] bigint NULL DEFAULT 0,
+    [RootFatoraID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblMarbleAccrual] (
+    [AccrualID] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [Fingerprint] nvarchar(250) NULL,
+    [JournalDocumentID] bigint NULL DEFAULT 0,
+    [JournalSheetID] bigint NULL DEFAULT 0,
+    [Posted] nvarchar(250) NULL,
+    [QaidID] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [TotalBase] decimal(18,3) NULL DEFAULT 0,
+    [TotalCurrency] decimal(18,3) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblMarbleCutWage] (
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [GroupID] bigint NULL DEFAULT 0,
+    [ItemNisbaID] bigint NULL DEFAULT 0,
+    [MaterialLineID] bigint NULL DEFAULT 0,
+    [NetMaterialCurrency] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [TechnicianName] nvarchar(250) NULL,
+    [TechnicianTreeID] bigint NULL DEFAULT 0,
+    [WageBase] nvarchar(250) NULL,
+    [WageCurrency] nvarchar(250) NULL,
+    [WageKind] bigint NULL DEFAULT 0,
+    [WageQuantity] decimal(18,3) NULL DEFAULT 0,
+    [WageRate] decimal(18,3) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblMarbleDailyWage] (
+    [AmountBase] decimal(18,3) NULL DEFAULT 0,
+    [AmountCurrency] decimal(18,3) NULL DEFAULT 0,
+    [CurrID] bigint NULL DEFAULT 0,
+    [CurrSarf] decimal(18,3) NULL DEFAULT 0,
+    [DayCount] bigint NULL DEFAULT 0,
+    [DayRate] decimal(18,3) NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [ExpenseTreeID] bigint NULL DEFAULT 0,
+    [JournalDocumentID] bigint NULL DEFAULT 0,
+    [JournalSheetID] bigint NULL DEFAULT 0,
+    [Note] nvarchar(max) NULL,
+    [Owned] nvarchar(250) NULL,
+    [QaidID] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SourceID] bigint NULL DEFAULT 0,
+    [TechnicianName] nvarchar(250) NULL,
+    [TechnicianTreeID] bigint NULL DEFAULT 0,
+    [WorkDate] datetime NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblMarbleGroup] (
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [GroupID] bigint NULL DEFAULT 0,
+    [LengthCm] decimal(18,3) NULL DEFAULT 0,
+    [MaterialLineID] bigint NULL DEFAULT 0,
+    [ParcelReference] nvarchar(250) NULL,
+    [PieceCount] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SketchMarkup] nvarchar(250) NULL,
+    [SourceBarcodeID] nvarchar(250) NULL,
+    [ThicknessCm] nvarchar(250) NULL,
+    [Version] nvarchar(250) NULL,
+    [WidthCm] decimal(18,3) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblMarbleOperation] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Category] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [Edges] nvarchar(250) NULL,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [FatoraHarakaID] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [GroupID] bigint NULL DEFAULT 0,
+    [InvoiceLineID] bigint NULL DEFAULT 0,
+    [ItemNisbaID] bigint NULL DEFAULT 0,
+    [ManualSalesQuantity] decimal(18,3) NULL DEFAULT 0,
+    [ManualWageQuantity] decimal(18,3) NULL DEFAULT 0,
+    [NetServiceCurrency] nvarchar(250) NULL,
+    [NewOperation] nvarchar(250) NULL,
+    [OldOperation] nvarchar(250) NULL,
+    [OperationID] bigint NULL DEFAULT 0,
+    [SalesQuantity] decimal(18,3) NULL DEFAULT 0,
+    [SalesUnit] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SellingPrice] decimal(18,3) NULL DEFAULT 0,
+    [ServiceItemID] bigint NULL DEFAULT 0,
+    [ServiceName] nvarchar(250) NULL,
+    [SketchMarkup] nvarchar(250) NULL,
+    [TechnicianName] nvarchar(250) NULL,
+    [TechnicianTreeID] bigint NULL DEFAULT 0,
+    [WageBase] nvarchar(250) NULL,
+    [WageCurrency] nvarchar(250) NULL,
+    [WageKind] bigint NULL DEFAULT 0,
+    [WageQuantity] decimal(18,3) NULL DEFAULT 0,
+    [WageRate] decimal(18,3) NULL DEFAULT 0,
+    [WageUnit] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblMarbleService] (
+    [Category] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [Enabled] nvarchar(250) NULL,
+    [SalesUnit] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [ServiceItemID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblMarbleTechnicianRate] (
+    [TechnicianTreeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [Enabled] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [ServiceItemID] bigint NULL DEFAULT 0,
+    [WageKind] bigint NULL DEFAULT 0,
+    [WageRate] decimal(18,3) NULL DEFAULT 0,
+    [WageUnit] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblMarbleWasteAllocation] (
+    [Del] int NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [ProductionLineID] bigint NULL DEFAULT 0,
+    [WasteSourceLineID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblMarbleWastePosting] (
+    [Del] int NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [ExpenseTreeID] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [JournalDocumentID] bigint NULL DEFAULT 0,
+    [JournalSheetID] bigint NULL DEFAULT 0,
+    [Posted] nvarchar(250) NULL,
+    [QaidID] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [TotalBase] decimal(18,3) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblMedicalMedicationSchedule] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [Dose] nvarchar(250) NULL,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EncounterID] bigint NULL DEFAULT 0,
+    [EnterNo] bigint NULL DEFAULT 0,
+    [GivenDate] datetime NULL,
+    [GivenTime] datetime NULL,
+    [GivenUser] nvarchar(250) NULL,
+    [ItemID] bigint NULL DEFAULT 0,
+    [LineKey] nvarchar(250) NULL,
+    [MedicationName] nvarchar(250) NULL,
+    [Note] nvarchar(max) NULL,
+    [PrescriptionID] bigint NULL DEFAULT 0,
+    [Route] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [ScheduledDate] datetime NULL,
+    [ScheduledTime] datetime NULL,
+    [SickNo] bigint NULL DEFAULT 0,
+    [SkipReason] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblMedicalNursingNote] (
+    [BloodPressure] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [EnterNo] bigint NULL DEFAULT 0,
+    [NoteAt] datetime NULL,
+    [NoteID] uniqueidentifier NULL,
+    [NoteText] nvarchar(max) NULL,
+    [NurseUser] nvarchar(250) NULL,
+    [Oxygen] nvarchar(250) NULL,
+    [Pulse] nvarchar(250) NULL,
+    [Respiration] nvarchar(250) NULL,
+    [Temperature] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblMedicalPrescription] (
+    [PrescriptionID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ChartGeneratedAt] datetime NULL,
+    [ChartVersion] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DocNo] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EiadaNo] bigint NULL DEFAULT 0,
+    [EncounterID] bigint NULL DEFAULT 0,
+    [EnterNo] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [PharmacyDocumentType] bigint NULL DEFAULT 0,
+    [PharmacyFatoraID] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SickNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblMedicalPrescriptionDispense] (
+    [Del] int NULL DEFAULT 0,
+    [DispenseID] bigint NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [PrescriptionID] bigint NULL DEFAULT 0,
+    [PresLineKey] nvarchar(250) NULL,
+    [Qty] decimal(18,3) NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblMedicalServiceEvent] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AttachmentID] bigint NULL DEFAULT 0,
+    [CreatedAt] datetime2 NULL,
+    [CreatedBy] nvarchar(100) NULL,
+    [Documentation] nvarchar(250) NULL,
+    [EventType] nvarchar(40) NULL,
+    [LabMahlolNo] bigint NULL DEFAULT 0,
+    [LabResult] nvarchar(250) NULL,
+    [MedicalServiceID] uniqueidentifier NULL,
+    [NewStatus] nvarchar(250) NULL,
+    [OldStatus] nvarchar(250) NULL,
+    [Reason] varchar(40) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblMedicalServiceExecution] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreatedAt] datetime2 NULL,
+    [CreatedBy] nvarchar(100) NULL,
+    [DocNo] bigint NULL DEFAULT 0,
+    [Documentation] nvarchar(250) NULL,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [EiadaNo] bigint NULL DEFAULT 0,
+    [EiadaTypeNo] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [ItemID] bigint NULL DEFAULT 0,
+    [ItemName] nvarchar(max) NULL,
+    [LabMahlolNo] bigint NULL DEFAULT 0,
+    [LabResult] nvarchar(250) NULL,
+    [MedicalServiceID] uniqueidentifier NULL,
+    [Quantity] decimal(18,3) NULL DEFAULT 0,
+    [RequestedDate] datetime NULL,
+    [RowVersion] nvarchar(250) NULL,
+    [SickNo] bigint NULL DEFAULT 0,
+    [SourceEncounterID] bigint NULL DEFAULT 0,
+    [UpdatedAt] datetime2(7) NULL,
+    [UpdatedBy] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblMedicalServiceInvoiceState] (
+    [AttemptID] bigint NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [IsPublishing] bit NULL DEFAULT 0,
+    [SickNo] bigint NULL DEFAULT 0,
+    [SnapshotXml] nvarchar(max) NULL,
+    [UpdatedAt] datetime2(7) NULL,
+    [UpdatedBy] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblMedicalSpecialtyModule] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EiadaNo] bigint NULL DEFAULT 0,
+    [EiadaTypeNo] bigint NULL DEFAULT 0,
+    [IsEnabled] bit NULL DEFAULT 0,
+    [ModuleCaption] nvarchar(250) NULL,
+    [ModuleKey] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SortOrder] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblMedicalTextTemplate] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [IsDoctorTemplate] bit NULL DEFAULT 0,
+    [IsFavorite] bit NULL DEFAULT 0,
+    [LastUseDate] datetime NULL,
+    [UseCount] bit NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblNisba] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Alnisba] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [DocNo] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EiadaNo] bigint NULL DEFAULT 0,
+    [ExamNo] bigint NULL DEFAULT 0,
+    [PriceNo] decimal(18,3) NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblOperationSchedule] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AlamalyaNo] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [OverlapAck] nvarchar(250) NULL,
+    [OverlapAckDate] datetime NULL,
+    [OverlapAckTime] datetime NULL,
+    [OverlapAckUser] nvarchar(250) NULL,
+    [OverlapDetail] nvarchar(250) NULL,
+    [ProcedureName] nvarchar(250) NULL,
+    [RoomItemID] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [ScheduleDate] datetime NULL,
+    [SickNo] bigint NULL DEFAULT 0,
+    [SurgeonDocNo] bigint NULL DEFAULT 0,
+    [TeamText] nvarchar(max) NULL,
+    [TimeFrom] nvarchar(250) NULL,
+    [TimeTo] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblParty] (
+    [PartyID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerTreeID] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [Email] nvarchar(250) NULL,
+    [Note] nvarchar(max) NULL,
+    [PartyName] nvarchar(250) NULL,
+    [Phone2] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SupplierTreeID] bigint NULL DEFAULT 0,
+    [TaxNo] decimal(18,3) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblPartyContact] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ContactName] nvarchar(250) NULL,
+    [ContactRole] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [Note] nvarchar(max) NULL,
+    [PartyID] bigint NULL DEFAULT 0,
+    [Phone] nvarchar(250) NULL,
+    [Preferred] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [WhatsApp] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblPartyLink] (
+    [ControlTreeID] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [IsCurrent] bit NULL DEFAULT 0,
+    [LinkID] bigint NULL DEFAULT 0,
+    [PartyID] bigint NULL DEFAULT 0,
+    [PartyType] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [TreeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblPatientClinicalForm] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EncounterID] bigint NULL DEFAULT 0,
+    [EnterNo] bigint NULL DEFAULT 0,
+    [FormKey] nvarchar(250) NULL,
+    [FormStatus] nvarchar(250) NULL,
+    [MeetingDate] datetime NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SickNo] bigint NULL DEFAULT 0,
+    [SignedDate] datetime NULL,
+    [SignedTime] datetime NULL,
+    [SignedUser] nvarchar(250) NULL,
+    [VersionNo] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblPatientClinicalFormApproval] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ApprovedDate] date NULL,
+    [ApprovedTime] nvarchar(20) NULL,
+    [Del] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [FormID] bigint NULL DEFAULT 0,
+    [InvalidateDate] datetime NULL,
+    [InvalidatedByRevision] nvarchar(250) NULL,
+    [InvalidateTime] datetime NULL,
+    [MemberDocNo] bigint NULL DEFAULT 0,
+    [MemberRole] nvarchar(250) NULL,
+    [MemberUserNo] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [ValidRevisionNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblPatientClinicalFormValue] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [FieldKey] nvarchar(250) NULL,
+    [FormID] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [ValueText] nvarchar(max) NULL,
+    [ValueType] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblPatientProblemList] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CurrentTreatment] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [LastReviewDate] datetime NULL,
+    [Notes] nvarchar(max) NULL,
+    [OnsetDate] datetime NULL,
+    [ProblemName] nvarchar(250) NULL,
+    [Severity] varchar(20) NULL,
+    [SickNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblPresDose] (
+    [Dose] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblPresDuration] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [Duration] nvarchar(250) NULL,
+    [DurationDays] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblPresFrquency] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DefaultTimes] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [FrequencyCode] nvarchar(250) NULL,
+    [Frquency] nvarchar(250) NULL,
+    [IsAsNeeded] bit NULL DEFAULT 0,
+    [IsStat] bit NULL DEFAULT 0,
+    [TimesPerDay] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblPresName] (
+    [Del] int NULL DEFAULT 0,
+    [MedicationId] bigint NULL DEFAULT 0,
+    [MedicationName] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblPresRoute] (
+    [Route] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblPresVisit] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BASE64] nvarchar(250) NULL,
+    [BINARY] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [Dose] nvarchar(250) NULL,
+    [Duration] nvarchar(250) NULL,
+    [ELEMENTS] nvarchar(250) NULL,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [Frquency] nvarchar(250) NULL,
+    [MedicationId] bigint NULL DEFAULT 0,
+    [MedicationName] nvarchar(250) NULL,
+    [PrescriptionID] bigint NULL DEFAULT 0,
+    [PresDurationDays] bigint NULL DEFAULT 0,
+    [PresFrequencyCode] nvarchar(250) NULL,
+    [PresItemID] bigint NULL DEFAULT 0,
+    [PresLineKey] nvarchar(250) NULL,
+    [PresQuantity] decimal(18,3) NULL DEFAULT 0,
+    [PresStartDate] datetime NULL,
+    [PresStartTime] datetime NULL,
+    [PresTimesPerDay] bigint NULL DEFAULT 0,
+    [Route] nvarchar(250) NULL,
+    [XSINIL] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblPrice] (
+    [PriceNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [PriceName] nvarchar(250) NULL,
+    [PriceNisba] decimal(18,3) NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblPriceExam] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ComNisba] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [DocNisba] nvarchar(250) NULL,
+    [EiadaNo] bigint NULL DEFAULT 0,
+    [ExamCount] bigint NULL DEFAULT 0,
+    [ExamMelsavel] nvarchar(250) NULL,
+    [ExamNo] bigint NULL DEFAULT 0,
+    [ItemID] bigint NULL DEFAULT 0,
+    [ItemSar] decimal(18,3) NULL DEFAULT 0,
+    [PriceExamNo] decimal(18,3) NULL DEFAULT 0,
+    [SickNisba] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblPriceExamNo] (
+    [ComNo] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [PriceExamName] nvarchar(250) NULL,
+    [PriceExamNo] decimal(18,3) NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblProgSetting] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AdminNote] nvarchar(max) NULL,
+    [AllowLocalUpdate] bit NULL DEFAULT 0,
+    [AllowQaidMaly] bit NULL DEFAULT 0,
+    [AllowSlahiaDate] bit NULL DEFAULT 0,
+    [AllowStore] bit NULL DEFAULT 0,
+    [AllowUnit] bit NULL DEFAULT 0,
+    [ArchivePrepareMode] bigint NULL DEFAULT 0,
+    [AsasAltahmel] nvarchar(250) NULL,
+    [AutoUpdateCheck] bit NULL DEFAULT 0,
+    [BackupIntervalHours] bigint NULL DEFAULT 0,
+    [BackupPath] nvarchar(250) NULL,
+    [CardMasrofNisba] decimal(18,3) NULL DEFAULT 0,
+    [ChFatoraBarcode] bit NULL DEFAULT 0,
+    [CodeLabelSize] nvarchar(250) NULL,
+    [CodePrinter] nvarchar(250) NULL,
+    [CompanyMessage] nvarchar(max) NULL,
+    [CostAsSarShra] decimal(18,3) NULL DEFAULT 0,
+    [CurrID] bigint NULL DEFAULT 0,
+    [DecimalsAmount] decimal(18,3) NULL DEFAULT 0,
+    [DecimalsCost] decimal(18,3) NULL DEFAULT 0,
+    [DecimalsPercent] decimal(18,3) NULL DEFAULT 0,
+    [DecimalsPrice] decimal(18,3) NULL DEFAULT 0,
+    [DecimalsQuantity] decimal(18,3) NULL DEFAULT 0,
+    [DecimalsRate] decimal(18,3) NULL DEFAULT 0,
+    [DeskSlimmingEnabled] bit NULL DEFAULT 0,
+    [DesktopOfflineMaxDays] bigint NULL DEFAULT 0,
+    [DesktopOfflineMirrorPath] nvarchar(250) NULL,
+    [DesktopOfflineOnLoss] nvarchar(250) NULL,
+    [DocumentClassificationEnabled] bit NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EndSession] bigint NULL DEFAULT 0,
+    [EnterFatoraGarmetra] nvarchar(250) NULL,
+    [EnterProject] nvarchar(250) NULL,
+    [EnterTreeCost] decimal(18,3) NULL DEFAULT 0,
+    [GroupTalabyaPrinter] nvarchar(250) NULL,
+    [HideTreeMelsavel] bit NULL DEFAULT 0,
+    [HospitalAdmissionFileFeeItemID] bigint NULL DEFAULT 0,
+    [LabExternalBilling] nvarchar(250) NULL,
+    [LabExternalPostJournal] nvarchar(250) NULL,
+    [LabExternalPriceSource] decimal(18,3) NULL DEFAULT 0,
+    [LabLabelPrinter] nvarchar(250) NULL,
+    [LabLabelsAtReception] nvarchar(250) NULL,
+    [LegacyOrderLinkUi] nvarchar(250) NULL,
+    [ManufacturingEffectiveCorrection] nvarchar(250) NULL,
+    [MarbleCatalogVersion] nvarchar(250) NULL,
+    [MarbleExpenseTreeID] bigint NULL DEFAULT 0,
+    [MarbleJournalSheetID] bigint NULL DEFAULT 0,
+    [MarbleSchemaReady] bit NULL DEFAULT 0,
+    [OrderApprovalLimit] decimal(18,3) NULL DEFAULT 0,
+    [OrderAutoPermit] nvarchar(250) NULL,
+    [OrderIssueInvoiceSheet] nvarchar(250) NULL,
+    [OrderProductionCreditTree] decimal(18,3) NULL DEFAULT 0,
+    [OrderProductionSheet] nvarchar(250) NULL,
+    [OrderProductionValuation] nvarchar(250) NULL,
+    [OrderReceiptInvoiceSheet] nvarchar(250) NULL,
+    [PaperType] bigint NULL DEFAULT 0,
+    [PrintAfterSave] nvarchar(250) NULL,
+    [ProgGroupNo] bigint NULL DEFAULT 0,
+    [ProgLogOut] bigint NULL DEFAULT 0,
+    [ProjectBudgetAlertMode] bigint NULL DEFAULT 0,
+    [PurchaseVarianceTolerance] decimal(18,3) NULL DEFAULT 0,
+    [ReligiousCityCode] nvarchar(32) NULL,
+    [ReligiousDailyContentNotifications] bit NULL DEFAULT 0,
+    [ReligiousNotificationSound] bit NULL DEFAULT 0,
+    [ReligiousOccasionNotifications] bit NULL DEFAULT 0,
+    [ReligiousPanelEnabled] bit NULL DEFAULT 0,
+    [ReligiousPrayerNotifications] bit NULL DEFAULT 0,
+    [SarSarf] decimal(18,3) NULL DEFAULT 0,
+    [SendDiagnosticsToSila] nvarchar(250) NULL,
+    [ServiceJobsEnabled] bit NULL DEFAULT 0,
+    [ServiceJobWaitSeconds] bigint NULL DEFAULT 0,
+    [SilaClassicShell] nvarchar(250) NULL,
+    [SkipCheackItemMelsavel] bit NULL DEFAULT 0,
+    [SkipSetItemOrHesabMelsavel] bigint NULL DEFAULT 0,
+    [SMSLastMelsavelMessage] nvarchar(max) NULL,
+    [StopAutoBackup] bit NULL DEFAULT 0,
+    [StopAutoClose] bit NULL DEFAULT 0,
+    [SubLedgerPickMode] bigint NULL DEFAULT 0,
+    [SystemEdit_Marble] nvarchar(250) NULL,
+    [SystemEdit_PelteZa] nvarchar(250) NULL,
+    [SystemEdit_Resturant] nvarchar(250) NULL,
+    [SystemEdit_Welvezo] nvarchar(250) NULL,
+    [SystemType] bigint NULL DEFAULT 0,
+    [TreeJardType] bigint NULL DEFAULT 0,
+    [TreeType] bigint NULL DEFAULT 0,
+    [UseBranches] bit NULL DEFAULT 0,
+    [UseCloudMailbox] bit NULL DEFAULT 0,
+    [UseCostCenters] bit NULL DEFAULT 0,
+    [UseDesktopOffline] bit NULL DEFAULT 0,
+    [UseItemExpiryDates] bit NULL DEFAULT 0,
+    [UseOrderWorkflow] bit NULL DEFAULT 0,
+    [UseOrderWorkOrder] bit NULL DEFAULT 0,
+    [UseProjects] bit NULL DEFAULT 0,
+    [UseSilaWorkspace] bit NULL DEFAULT 0,
+    [UseSubLedger] bit NULL DEFAULT 0,
+    [VelratoAiDocumentMode] bigint NULL DEFAULT 0,
+    [VerNumber] nvarchar(250) NULL,
+    [WhatsAppLastMelsavelMessage] nvarchar(max) NULL,
+    [YearStartDate] datetime NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblProject] (
+    [ProjectID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BranchID] bigint NULL DEFAULT 0,
+    [BudgetAlertMode] bigint NULL DEFAULT 0,
+    [ContractValue] decimal(18,3) NULL DEFAULT 0,
+    [CustomerTreeID] bigint NULL DEFAULT 0,
+    [DateFinish] nvarchar(250) NULL,
+    [DateStart] nvarchar(250) NULL,
+    [DefaultTreeCostID] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EstimatedCost] decimal(18,3) NULL DEFAULT 0,
+    [HideProject] bit NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
+    [Number] bigint NULL DEFAULT 0,
+    [ParentName] nvarchar(250) NULL,
+    [ProjectDetails] nvarchar(max) NULL,
+    [ProjectName] nvarchar(250) NULL,
+    [ProjectNo] bigint NULL DEFAULT 0,
+    [ProjectState] bigint NULL DEFAULT 0,
+    [ProjectType] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblProjectItem] (
+    [ProjectItemID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [HideItem] bit NULL DEFAULT 0,
+    [ItemCount] int NULL DEFAULT 0,
+    [ItemName] nvarchar(max) NULL,
+    [ItemNo] bigint NULL DEFAULT 0,
+    [LastAlertThreshold] nvarchar(250) NULL,
+    [Note] nvarchar(max) NULL,
+    [PlannedCost] decimal(18,3) NULL DEFAULT 0,
+    [PlannedTotal] decimal(18,3) NULL DEFAULT 0,
+    [ProjectID] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SortOrder] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblPurchaseVariance] (
+    [AcceptedAt] datetime NULL,
+    [AcceptedBy] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [Difference] nvarchar(250) NULL,
+    [DifferencePercent] decimal(18,3) NULL DEFAULT 0,
+    [InvoiceDocType] bigint NULL DEFAULT 0,
+    [InvoicedPrice] decimal(18,3) NULL DEFAULT 0,
+    [InvoicedQty] decimal(18,3) NULL DEFAULT 0,
+    [InvoiceFatoraID] bigint NULL DEFAULT 0,
+    [InvoiceLineID] bigint NULL DEFAULT 0,
+    [ItemID] bigint NULL DEFAULT 0,
+    [Note] nvarchar(max) NULL,
+    [OrderDocType] bigint NULL DEFAULT 0,
+    [OrderedPrice] decimal(18,3) NULL DEFAULT 0,
+    [OrderedQty] decimal(18,3) NULL DEFAULT 0,
+    [OrderFatoraID] bigint NULL DEFAULT 0,
+    [OrderLineID] bigint NULL DEFAULT 0,
+    [ReceivedQty] decimal(18,3) NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [TolerancePercent] decimal(18,3) NULL DEFAULT 0,
+    [VarianceID] bigint NULL DEFAULT 0,
+    [VarianceKind] bigint NULL DEFAULT 0,
+    [WithinTolerance] decimal(18,3) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblQaid] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Amount] decimal(18,3) NULL DEFAULT 0,
+    [BranchID] bigint NULL DEFAULT 0,
+    [CDa] nvarchar(250) NULL,
+    [CMa] nvarchar(250) NULL,
+    [Credit] decimal(18,3) NULL DEFAULT 0,
+    [Curr] nvarchar(250) NULL,
+    [CurrCost] decimal(18,3) NULL DEFAULT 0,
+    [CurrDa] nvarchar(250) NULL,
+    [CurrID] bigint NULL DEFAULT 0,
+    [CurrMa] nvarchar(250) NULL,
+    [CurrSarf] decimal(18,3) NULL DEFAULT 0,
+    [da] nvarchar(250) NULL,
+    [Debit] decimal(18,3) NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DocNo] bigint NULL DEFAULT 0,
+    [DocumentID] bigint NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [DocumentWait] int NULL DEFAULT 0,
+    [EiadaNo] bigint NULL DEFAULT 0,
+    [EnterNo] bigint NULL DEFAULT 0,
+    [ForeignLines] nvarchar(250) NULL,
+    [GarmetraAmalHarakaType] bigint NULL DEFAULT 0,
+    [GarmetraAmalID] bigint NULL DEFAULT 0,
+    [LineCount] bigint NULL DEFAULT 0,
+    [LineDate] datetime NULL,
+    [ma] nvarchar(250) NULL,
+    [Note] nvarchar(max) NULL,
+    [ProjectID] bigint NULL DEFAULT 0,
+    [ProjectItemID] bigint NULL DEFAULT 0,
+    [QaidID] bigint NULL DEFAULT 0,
+    [RecNote] nvarchar(max) NULL,
+    [Score] nvarchar(250) NULL,
+    [SetPoint] nvarchar(250) NULL,
+    [SetPointNote] nvarchar(max) NULL,
+    [SickNo] bigint NULL DEFAULT 0,
+    [SilaLineOrder] bigint NULL DEFAULT 0,
+    [TreeCostID] bigint NULL DEFAULT 0,
+    [TreeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblQaidNo] (
+    [QaidID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BranchID] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [DocumentClassification] tinyint NULL DEFAULT 0,
+    [DocumentDate] datetime NULL,
+    [DocumentID] bigint NULL DEFAULT 0,
+    [DocumentNo] nvarchar(200) NULL,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [DocumentWait] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
+    [IsQaidFirst] bit NULL DEFAULT 0,
+    [IsQaidLast] bigint NULL DEFAULT 0,
+    [KeyId] bigint NULL DEFAULT 0,
+    [ProjectID] bigint NULL DEFAULT 0,
+    [ProjectItemID] bigint NULL DEFAULT 0,
+    [QaidDate] datetime NULL,
+    [QaidDon] bigint NULL DEFAULT 0,
+    [QaidNote] nvarchar(max) NULL,
+    [QaidSheetID] bigint NULL DEFAULT 0,
+    [ReminderDate] datetime NULL,
+    [ReminderNote] nvarchar(max) NULL,
+    [ReminderTime] datetime NULL,
+    [RolloverID] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [Sheet] nvarchar(250) NULL,
+    [ShiftID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblReminder] (
+    [ReminderID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ActionType] nvarchar(250) NULL,
+    [AlertText] nvarchar(max) NULL,
+    [ChStoreOrders] bit NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [EventAt] datetime NULL,
+    [FireAt] datetime NULL,
+    [GroupNo] bigint NULL DEFAULT 0,
+    [LeadMinutes] bigint NULL DEFAULT 0,
+    [RecipientDoneAt] datetime NULL,
+    [RecipientReadAt] datetime NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SnoozeUntil] nvarchar(250) NULL,
+    [SourceID] bigint NULL DEFAULT 0,
+    [SourceKind] nvarchar(50) NULL,
+    [SourceSheetID] bigint NULL DEFAULT 0,
+    [SourceStamp] nvarchar(250) NULL,
+    [State] nvarchar(250) NULL,
+    [TargetUserNo] bigint NULL DEFAULT 0,
+    [Title] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblReports] (
+    [CreatedBy] nvarchar(250) NULL,
+    [CreatedOn] datetime2(0) NULL,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [ReportId] bigint NULL DEFAULT 0,
+    [ReportLayout] nvarchar(250) NULL,
+    [ReportName] nvarchar(250) NULL,
+    [UpdatedBy] nvarchar(250) NULL,
+    [UpdatedOn] datetime2(0) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblRfqQuote] (
+    [QuoteID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CurrID] bigint NULL DEFAULT 0,
+    [CurrSarf] decimal(18,3) NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [LeadDays] bigint NULL DEFAULT 0,
+    [Note] nvarchar(max) NULL,
+    [PaymentTerms] nvarchar(250) NULL,
+    [RfqDocType] bigint NULL DEFAULT 0,
+    [RfqFatoraID] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SupplierTreeID] bigint NULL DEFAULT 0,
+    [ValidUntil] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblRfqQuoteLine] (
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [ItemID] bigint NULL DEFAULT 0,
+    [Price] decimal(18,3) NULL DEFAULT 0,
+    [Qty] decimal(18,3) NULL DEFAULT 0,
+    [QuoteID] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SourceLineID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblRfqSupplier] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [RfqDocType] bigint NULL DEFAULT 0,
+    [RfqFatoraID] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [State] nvarchar(250) NULL,
+    [SupplierTreeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblRoom] (
+    [RoomID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [RoomName] nvarchar(250) NULL,
+    [RoomSar] decimal(18,3) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblRoomAttachedService] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [QtyPerDay] decimal(18,3) NULL DEFAULT 0,
+    [RoomItemID] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [ServiceItemID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblScanner] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [DelNote] nvarchar(max) NULL,
+    [DocumentID] bigint NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [FileData] nvarchar(250) NULL,
+    [FileGroup] nvarchar(250) NULL,
+    [FileName] nvarchar(250) NULL,
+    [FileType] bigint NULL DEFAULT 0,
+    [MedicalServiceID] uniqueidentifier NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblSecurity] (
+    [GroupNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AllowApproveFinancialStatements] bit NULL DEFAULT 0,
+    [AllowChangeCardKhazena] bit NULL DEFAULT 0,
+    [AllowChangeEsalKhazena] bit NULL DEFAULT 0,
+    [AllowCheckIn] bit NULL DEFAULT 0,
+    [AllowCheckOut] bit NULL DEFAULT 0,
+    [AllowCreateFromOrder] bit NULL DEFAULT 0,
+    [AllowFatoraAjel] bit NULL DEFAULT 0,
+    [AllowFatoraNaqdy] bit NULL DEFAULT 0,
+    [AllowFinancialTxnApprove] bit NULL DEFAULT 0,
+    [AllowFiscalYearZeroOnly] bit NULL DEFAULT 0,
+    [AllowLockDocument] bit NULL DEFAULT 0,
+    [AllowOrderApproveLarge] bit NULL DEFAULT 0,
+    [AllowOrderClose] bit NULL DEFAULT 0,
+    [AllowOrderConfirm] bit NULL DEFAULT 0,
+    [AllowOrderOverdeliver] bit NULL DEFAULT 0,
+    [AllowOrderPrice] bit NULL DEFAULT 0,
+    [AllowOrderReopen] bit NULL DEFAULT 0,
+    [AllowPermitFromOrder] bit NULL DEFAULT 0,
+    [AllowPermitOverdeliver] bit NULL DEFAULT 0,
+    [AllowPermitPrices] bit NULL DEFAULT 0,
+    [AllowPrepareFinancialStatements] bit NULL DEFAULT 0,
+    [AllowPrintFatora] bit NULL DEFAULT 0,
+    [AllowPrintTalabya] bit NULL DEFAULT 0,
+    [AllowPurchaseVarianceAccept] bit NULL DEFAULT 0,
+    [AllowSameDatabaseClose] bit NULL DEFAULT 0,
+    [AllowWebSyncManage] bit NULL DEFAULT 0,
+    [BarAccountTransactions] bit NULL DEFAULT 0,
+    [BarAllowConfirmGarmetraAmal] bit NULL DEFAULT 0,
+    [BarBank] bit NULL DEFAULT 0,
+    [BarBioTime] bit NULL DEFAULT 0,
+    [BarBranch] bit NULL DEFAULT 0,
+    [BarBranchReports] bit NULL DEFAULT 0,
+    [BarChangeDocumentClassification] bit NULL DEFAULT 0,
+    [BarConfidentialDocuments] bit NULL DEFAULT 0,
+    [BarCurrencyEsalPay] bit NULL DEFAULT 0,
+    [BarCurrencyEsalShra] bit NULL DEFAULT 0,
+    [BarCustomer] bit NULL DEFAULT 0,
+    [BarCustomerGroup] bit NULL DEFAULT 0,
+    [BarEmployee] bit NULL DEFAULT 0,
+    [BarEsalHaraka] bit NULL DEFAULT 0,
+    [BarEsalQabd] bit NULL DEFAULT 0,
+    [BarEsalSarf] bit NULL DEFAULT 0,
+    [BarEsalTahweel] bit NULL DEFAULT 0,
+    [BarFatoraEntaj] bit NULL DEFAULT 0,
+    [BarFatoraEstelam] bit NULL DEFAULT 0,
+    [BarFatoraFirst] bit NULL DEFAULT 0,
+    [BarFatoraGarmetraPayNo] bit NULL DEFAULT 0,
+    [BarFatoraGarmetraShraNo] bit NULL DEFAULT 0,
+    [BarFatoraHajez] bit NULL DEFAULT 0,
+    [BarFatoraHaraka] bit NULL DEFAULT 0,
+    [BarFatoraPay] bit NULL DEFAULT 0,
+    [BarFatoraReturnPay] bit NULL DEFAULT 0,
+    [BarFatoraReturnShra] bit NULL DEFAULT 0,
+    [BarFatoraSarf] bit NULL DEFAULT 0,
+    [BarFatoraShra] bit NULL DEFAULT 0,
+    [BarFatoraStore] bit NULL DEFAULT 0,
+    [BarFatoraTempPay] bit NULL DEFAULT 0,
+    [BarFatoraTempShra] bit NULL DEFAULT 0,
+    [BarFinalReport] bit NULL DEFAULT 0,
+    [BarFinancialStatements] bit NULL DEFAULT 0,
+    [BarFinancialTxn] bit NULL DEFAULT 0,
+    [BarGarmetraAmal] bit NULL DEFAULT 0,
+    [BarGarmetraAmalHaraka] bit NULL DEFAULT 0,
+    [BarHospitalAdmissionBoard] bit NULL DEFAULT 0,
+    [BarHospitalAmalya] bit NULL DEFAULT 0,
+    [BarHospitalNursing] bit NULL DEFAULT 0,
+    [BarInfo] bit NULL DEFAULT 0,
+    [BarItem] bit NULL DEFAULT 0,
+    [BarItemHaraka] bit NULL DEFAULT 0,
+    [BarItemJard] bit NULL DEFAULT 0,
+    [BarItemJardMemo] bit NULL DEFAULT 0,
+    [BarItemJardValueCorrection] int NULL DEFAULT 0,
+    [BarItemMelsavel] bit NULL DEFAULT 0,
+    [BarKhazena] bit NULL DEFAULT 0,
+    [BarMakhzonHaraka] bit NULL DEFAULT 0,
+    [BarMandob] bit NULL DEFAULT 0,
+    [BarMasrof] bit NULL DEFAULT 0,
+    [BarMezanAlmoraja] bit NULL DEFAULT 0,
+    [BarMojmalDakhl] bit NULL DEFAULT 0,
+    [BarOtherDaen] bit NULL DEFAULT 0,
+    [BarOtherMaden] bit NULL DEFAULT 0,
+    [BarParty] bit NULL DEFAULT 0,
+    [BarProject] bit NULL DEFAULT 0,
+    [BarProjectAllocation] bit NULL DEFAULT 0,
+    [BarProjectHaraka] bit NULL DEFAULT 0,
+    [BarProjectVariance] bit NULL DEFAULT 0,
+    [BarPurchaseAnalysis] bit NULL DEFAULT 0,
+    [BarQaidHaraka] bit NULL DEFAULT 0,
+    [BarQaidMaly] bit NULL DEFAULT 0,
+    [BarQaidTaswya] bit NULL DEFAULT 0,
+    [BarQaidTaswyaCard] bit NULL DEFAULT 0,
+    [BarRoom] bit NULL DEFAULT 0,
+    [BarRoomHaraka] bit NULL DEFAULT 0,
+    [BarSecurity] bit NULL DEFAULT 0,
+    [BarSetting] bit NULL DEFAULT 0,
+    [BarSheet] bit NULL DEFAULT 0,
+    [BarShiftAnalysis] int NULL DEFAULT 0,
+    [BarShiftArchive] int NULL DEFAULT 0,
+    [BarShiftClose] int NULL DEFAULT 0,
+    [BarShiftJoin] int NULL DEFAULT 0,
+    [BarShiftOpen] int NULL DEFAULT 0,
+    [BarShiftUsers] int NULL DEFAULT 0,
+    [BarSilaAi] bit NULL DEFAULT 0,
+    [BarSubLedger] bit NULL DEFAULT 0,
+    [BarSubLedgerParties] bit NULL DEFAULT 0,
+    [BarSubLedgerSetup] bit NULL DEFAULT 0,
+    [BarSupplier] bit NULL DEFAULT 0,
+    [BarSupplierPerformance] bit NULL DEFAULT 0,
+    [BarSupplierPriceList] bit NULL DEFAULT 0,
+    [BarTarkeba] bit NULL DEFAULT 0,
+    [BarTopSecretDocuments] bit NULL DEFAULT 0,
+    [BarTree] bit NULL DEFAULT 0,
+    [BarTreeCost] bit NULL DEFAULT 0,
+    [BarTreeHaraka] bit NULL DEFAULT 0,
+    [BarTreeHarakaKhazena] bit NULL DEFAULT 0,
+    [BarTreeMelsavel] bit NULL DEFAULT 0,
+    [BarTreeMelsavel_Madenon] bit NULL DEFAULT 0,
+    [BarTreeMelsavel_Supplier] bit NULL DEFAULT 0,
+    [BarTreeStatic] bit NULL DEFAULT 0,
+    [BarUserHistory] bit NULL DEFAULT 0,
+    [BarVelratoAi] bit NULL DEFAULT 0,
+    [BarWebSyncCenter] bit NULL DEFAULT 0,
+    [BarWelvezoDriver] bit NULL DEFAULT 0,
+    [BarWelvezoEsalHajez] bit NULL DEFAULT 0,
+    [BarWelvezoNaqlList] bit NULL DEFAULT 0,
+    [BarWhatsApp] bit NULL DEFAULT 0,
+    [CanFatoraPayDon] bit NULL DEFAULT 0,
+    [CanFatoraShraDon] bit NULL DEFAULT 0,
+    [ChangeBranch] nvarchar(250) NULL,
+    [ChangeProject] nvarchar(250) NULL,
+    [ChangeSarPay] decimal(18,3) NULL DEFAULT 0,
+    [ChangeStore] bigint NULL DEFAULT 0,
+    [ChangeTreeCost] decimal(18,3) NULL DEFAULT 0,
+    [ChDeleteHaraka] bit NULL DEFAULT 0,
+    [ChEditHaraka] bit NULL DEFAULT 0,
+    [ChRemoveFatoraItem] bit NULL DEFAULT 0,
+    [CurrAlkhasmNisba] nvarchar(250) NULL,
+    [FatoraType] bigint NULL DEFAULT 0,
+    [GroupName] nvarchar(250) NULL,
+    [HideFatoraDetails] bit NULL DEFAULT 0,
+    [IDENTITY_INSERT] nvarchar(250) NULL,
+    [PermissionInstanceID] uniqueidentifier NULL,
+    [RibbonPageAlEsalat] bit NULL DEFAULT 0,
+    [RibbonPageAlmakhzon] bit NULL DEFAULT 0,
+    [RibbonPageCards] bit NULL DEFAULT 0,
+    [RibbonPageFatora] bit NULL DEFAULT 0,
+    [RibbonPageGarmetraAmal] bit NULL DEFAULT 0,
+    [RibbonPageGroup_HospitalClinics] bit NULL DEFAULT 0,
+    [RibbonPageGroup_HospitalClinicsReport] bit NULL DEFAULT 0,
+    [RibbonPageGroup_HospitalInpatient] bit NULL DEFAULT 0,
+    [RibbonPageGroup_HospitalInpatientReport] bit NULL DEFAULT 0,
+    [RibbonPageHesaba] bit NULL DEFAULT 0,
+    [RibbonPageRoom] bit NULL DEFAULT 0,
+    [RibbonPageSetting] bit NULL DEFAULT 0,
+    [ShowAllBranches] bit NULL DEFAULT 0,
+    [ShowAllDocument] bit NULL DEFAULT 0,
+    [ShowAllTree] bit NULL DEFAULT 0,
+    [ShowHideProject] bit NULL DEFAULT 0,
+    [ShowHideTree] bit NULL DEFAULT 0,
+    [ShowHideTreeCost] bit NULL DEFAULT 0,
+    [ShowSarPay] bit NULL DEFAULT 0,
+    [ShowUserShortCutButton] bit NULL DEFAULT 0,
+    [SkipFatoraGarmetra] bit NULL DEFAULT 0,
+    [SkipMaxMelsavel] bit NULL DEFAULT 0,
+    [SkipProjectBudget] bit NULL DEFAULT 0,
+    [SubLedgerPickMode] bigint NULL DEFAULT 0,
+    [UserSarType] bigint NULL DEFAULT 0,
+    [UserSkipItemMelsavel] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblSerialNumber] (
+    [SerialID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [ItemIDNumber] bigint NULL DEFAULT 0,
+    [SerialItemID] nvarchar(250) NULL,
+    [SerialKmiaPay] nvarchar(250) NULL,
+    [SerialKmiaShra] nvarchar(250) NULL,
+    [SerialNumber] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblSheet] (
+    [SheetID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AllowFatoraItemGroupSheet] bit NULL DEFAULT 0,
+    [BillingPolicy] nvarchar(250) NULL,
+    [BranchID] bigint NULL DEFAULT 0,
+    [CardKhazenaID] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EsalCurrID] bigint NULL DEFAULT 0,
+    [EsalTreeID_da] bigint NULL DEFAULT 0,
+    [EsalTreeID_da2] bigint NULL DEFAULT 0,
+    [EsalTreeID_ma] bigint NULL DEFAULT 0,
+    [EsalTreeID_ma2] bigint NULL DEFAULT 0,
+    [Fatora_Hajez] nvarchar(250) NULL,
+    [Fatora_Hotel] nvarchar(250) NULL,
+    [Fatora_Masrof] nvarchar(250) NULL,
+    [Fatora_Resturant] nvarchar(250) NULL,
+    [FatoraCurrID] bigint NULL DEFAULT 0,
+    [FatoraEntajStoreID] bigint NULL DEFAULT 0,
+    [FatoraSarType] bigint NULL DEFAULT 0,
+    [FatoraStoreID] bigint NULL DEFAULT 0,
+    [FatoraTreeCostID] bigint NULL DEFAULT 0,
+    [IsMainBranch] bit NULL DEFAULT 0,
+    [KhazenaID] bigint NULL DEFAULT 0,
+    [KmiaPay] nvarchar(250) NULL,
+    [KmiaShra] nvarchar(250) NULL,
+    [LoanTo] nvarchar(250) NULL,
+    [LoanUtc] datetime NULL,
+    [Name] nvarchar(250) NULL,
+    [NextNumber] bigint NULL DEFAULT 0,
+    [Number] bigint NULL DEFAULT 0,
+    [NumberPadding] nvarchar(250) NULL,
+    [NumberPrefix] nvarchar(250) NULL,
+    [NumberYear] int NULL DEFAULT 0,
+    [NumberYearly] nvarchar(250) NULL,
+    [OpeningBank] decimal(18,3) NULL DEFAULT 0,
+    [OpeningCash] decimal(18,3) NULL DEFAULT 0,
+    [OrderWorkflow] nvarchar(250) NULL,
+    [OutputStoreID] bigint NULL DEFAULT 0,
+    [Padding] nvarchar(250) NULL,
+    [PaperType] bigint NULL DEFAULT 0,
+    [Prefix] nvarchar(250) NULL,
+    [PrintFatoraTaslem] nvarchar(250) NULL,
+    [QaidCurrID] bigint NULL DEFAULT 0,
+    [QaidDocumentSing] nvarchar(250) NULL,
+    [QaidSheetID] bigint NULL DEFAULT 0,
+    [QaidTreeCostID] bigint NULL DEFAULT 0,
+    [RawStoreID] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SheetName] nvarchar(max) NULL,
+    [ShiftID] bigint NULL DEFAULT 0,
+    [ShowAlbaad] bit NULL DEFAULT 0,
+    [SkipSetItemOrHesabMelsavel] bigint NULL DEFAULT 0,
+    [StopFatoraCostSale] bit NULL DEFAULT 0,
+    [StopFatoraHaraka] bit NULL DEFAULT 0,
+    [StopFatoraQaid] bigint NULL DEFAULT 0,
+    [TblNoName] nvarchar(250) NULL,
+    [TreeID_AjezFaiedStore] bigint NULL DEFAULT 0,
+    [TreeID_AlKhasmAlMasmoh] bigint NULL DEFAULT 0,
+    [TreeID_AlKhasmAlMoktasab] bigint NULL DEFAULT 0,
+    [TreeID_AlKhasmAlMoktasab1] bigint NULL DEFAULT 0,
+    [TreeID_CostSale] bigint NULL DEFAULT 0,
+    [TreeID_Customer] bigint NULL DEFAULT 0,
+    [TreeID_FatoraTree] bigint NULL DEFAULT 0,
+    [TreeID_FatoraTree2] bigint NULL DEFAULT 0,
+    [TreeID_MandobMasrof] bigint NULL DEFAULT 0,
+    [TreeID_MardodPay] bigint NULL DEFAULT 0,
+    [TreeID_MardodShra] bigint NULL DEFAULT 0,
+    [TreeID_Supplier] bigint NULL DEFAULT 0,
+    [TreeID_TotalPay] bigint NULL DEFAULT 0,
+    [TreeID_TotalShra] bigint NULL DEFAULT 0,
+    [UserName] nvarchar(250) NULL,
+    [UserNo] bigint NULL DEFAULT 0,
+    [Yearly] nvarchar(250) NULL,
+    [YearNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblShippingCompany] (
+    [Del] int NULL DEFAULT 0,
+    [ShippingComID] bigint NULL DEFAULT 0,
+    [ShippingComName] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblShortCut] (
+    [ButtonName] nvarchar(250) NULL,
+    [ItemID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblSick] (
+    [AgeMonths] nvarchar(250) NULL,
+    [BirthDate] datetime NULL,
+    [BloodGroup] nvarchar(250) NULL,
+    [CardType] bigint NULL DEFAULT 0,
+    [ChCompany] bit NULL DEFAULT 0,
+    [ChPrivate] bit NULL DEFAULT 0,
+    [ComNo] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EmpID] bigint NULL DEFAULT 0,
+    [KafilMobile] nvarchar(250) NULL,
+    [KafilName] nvarchar(250) NULL,
+    [Mobile] nvarchar(250) NULL,
+    [MotherName] nvarchar(250) NULL,
+    [NatID] bigint NULL DEFAULT 0,
+    [PriceExamNo] decimal(18,3) NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [Sex] nvarchar(250) NULL,
+    [SickBarcode] nvarchar(250) NULL,
+    [SickComID] bigint NULL DEFAULT 0,
+    [SickName] nvarchar(250) NULL,
+    [SickNo] bigint NULL DEFAULT 0,
+    [SickPlace] nvarchar(250) NULL,
+    [StopCard] bit NULL DEFAULT 0,
+    [TreeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblSickNo] (
+    [SickNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblSilaBranchLocalCopy] (
+    [BranchID] bigint NULL DEFAULT 0,
+    [DatabaseName] nvarchar(250) NULL,
+    [LastRefreshUtc] datetime2 NULL,
+    [LoginName] nvarchar(250) NULL,
+    [MachineKey] nvarchar(250) NULL,
+    [MachineName] nvarchar(250) NULL,
+    [ProgramVersion] nvarchar(250) NULL,
+    [ReconcileDiff] int NULL DEFAULT 0,
+    [ReconcileText] nvarchar(max) NULL,
+    [ReconcileUtc] datetime2(0) NULL,
+    [RegisteredUtc] datetime2(0) NULL,
+    [ServerName] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblSilaBranchSeedLink] (
+    [CompanyDatabase] nvarchar(128) NULL,
+    [CompanyEngine] nvarchar(256) NULL,
+    [CompanyLogin] nvarchar(128) NULL,
+    [CompanyPassword] nvarchar(250) NULL,
+    [SeedId] uniqueidentifier NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblSlahiaDate] (
+    [Col5] nvarchar(250) NULL,
+    [ItemID] bigint NULL DEFAULT 0,
+    [SlahiaDate] date NULL,
+    [SlahiaMelsavel] nvarchar(250) NULL,
+    [StoreID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblStore] (
+    [StoreID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BranchID] bigint NULL DEFAULT 0,
+    [FixedAssetID] bigint NULL DEFAULT 0,
+    [IncomingBaseQuantity] decimal(18,3) NULL DEFAULT 0,
+    [ItemID] bigint NULL DEFAULT 0,
+    [MatchScore] nvarchar(250) NULL,
+    [MovementLineCount] bigint NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
+    [NetPeriodBaseQuantity] decimal(18,3) NULL DEFAULT 0,
+    [Number] bigint NULL DEFAULT 0,
+    [OutgoingBaseQuantity] decimal(18,3) NULL DEFAULT 0,
+    [ParentName] nvarchar(250) NULL,
+    [ReorderLevel] bigint NULL DEFAULT 0,
+    [StoreBalance] decimal(18,3) NULL DEFAULT 0,
+    [StoreName] nvarchar(250) NULL,
+    [StoreTreeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblStoreItem] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ItemCost] decimal(21,6) NULL DEFAULT 0,
+    [ItemID] bigint NULL DEFAULT 0,
+    [Qty] decimal(18,3) NULL DEFAULT 0,
+    [StoreID] bigint NULL DEFAULT 0,
+    [StoreMelsavel] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblStoreOrderNotice] (
+    [ConnectorID] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [NoticeID] bigint NULL DEFAULT 0,
+    [OrderID] bigint NULL DEFAULT 0,
+    [ReceivedAtUtc] datetime NULL,
+    [RequestID] uniqueidentifier NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblStoreOrderNoticeEpoch] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [StartedAtUtc] datetime NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblSubLedgerControl] (
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [Note] nvarchar(max) NULL,
+    [PartyType] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SortOrder] int NULL DEFAULT 0,
+    [TreeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblSubLedgerType] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Caption] nvarchar(250) NULL,
+    [ClassCode] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [IsDebit] bit NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [TypeCode] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblSupplierPriceList] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CurrID] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [FromDate] datetime NULL,
+    [ItemID] bigint NULL DEFAULT 0,
+    [MinQty] decimal(18,3) NULL DEFAULT 0,
+    [Note] nvarchar(max) NULL,
+    [Price] decimal(18,3) NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SupplierTreeID] bigint NULL DEFAULT 0,
+    [ToDate] datetime NULL,
+    [UnitID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblTabControl] (
+    [TabName] nvarchar(250) NULL,
+    [TabText] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblTarkeba] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EnterKmia] nvarchar(250) NULL,
+    [ItemID] bigint NULL DEFAULT 0,
+    [ItemKmia] nvarchar(250) NULL,
+    [ItemType] bigint NULL DEFAULT 0,
+    [Kmia] nvarchar(250) NULL,
+    [MontajID] bigint NULL DEFAULT 0,
+    [MontajKmia] nvarchar(250) NULL,
+    [MontajUnitID] bigint NULL DEFAULT 0,
+    [UnitID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblTarkebaExpense] (
+    [CurrID] bigint NULL DEFAULT 0,
+    [MontajID] bigint NULL DEFAULT 0,
+    [Note] nvarchar(max) NULL,
+    [SortOrder] int NULL DEFAULT 0,
+    [TemplateExpenseID] bigint NULL DEFAULT 0,
+    [TreeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblTelegramBotUsageLimit] (
+    [ActualCostUsd] decimal(18,3) NULL DEFAULT 0,
+    [AiRequestCount] bigint NULL DEFAULT 0,
+    [CachedTokens] nvarchar(250) NULL,
+    [ChatID] bigint NULL DEFAULT 0,
+    [EstimatedCostUsd] decimal(18,3) NULL DEFAULT 0,
+    [InputTokens] bigint NULL DEFAULT 0,
+    [LastModelName] nvarchar(250) NULL,
+    [OutputTokens] bigint NULL DEFAULT 0,
+    [ReasoningTokens] nvarchar(250) NULL,
+    [RequestCount] int NULL DEFAULT 0,
+    [TelegramUserID] bigint NULL DEFAULT 0,
+    [TokensUsed] nvarchar(250) NULL,
+    [UsageDate] date NULL,
+    [UserNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblTelegramBotUser] (
+    [ApprovedByUser] nvarchar(250) NULL,
+    [ChatId] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DisplayName] nvarchar(250) NULL,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [FirstSeenAt] datetime NULL,
+    [LastLoginAt] datetime NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [TelegramUserId] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblTelegramConversation] (
+    [ConversationID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ChatId] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [LastMessageAt] datetime NULL,
+    [RollingSummary] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [StartedAt] datetime NULL,
+    [SummaryUpToMessageID] bigint NULL DEFAULT 0,
+    [TelegramUserId] bigint NULL DEFAULT 0,
+    [TurnCount] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblTelegramMessage] (
+    [MessageID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Content] nvarchar(250) NULL,
+    [ConversationID] bigint NULL DEFAULT 0,
+    [CostUsd] decimal(18,6) NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [InputTokens] bigint NULL DEFAULT 0,
+    [LatencyMs] bigint NULL DEFAULT 0,
+    [OutputTokens] bigint NULL DEFAULT 0,
+    [RequestId] uniqueidentifier NULL,
+    [ResultClassification] nvarchar(250) NULL,
+    [Role] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [ToolArgsJson] nvarchar(max) NULL,
+    [ToolName] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblTelegramUserPreference] (
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [PrefKey] nvarchar(250) NULL,
+    [PrefValue] decimal(18,3) NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblTree] (
+    [TreeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AccountClass] nvarchar(250) NULL,
+    [AccountClassManual] nvarchar(250) NULL,
+    [Amount] decimal(18,3) NULL DEFAULT 0,
+    [CarColor] nvarchar(250) NULL,
+    [CarCountry] nvarchar(250) NULL,
+    [CardParentOverrideID] bigint NULL DEFAULT 0,
+    [CarEngine] nvarchar(250) NULL,
+    [CarIDNo] nvarchar(250) NULL,
+    [CarMeter] decimal(18,3) NULL DEFAULT 0,
+    [CarMoreInfo] nvarchar(250) NULL,
+    [CarName] nvarchar(250) NULL,
+    [CarYearMade] nvarchar(250) NULL,
+    [CheckInDate] bit NULL DEFAULT 0,
+    [CheckOutDate] bit NULL DEFAULT 0,
+    [ChShowInAllTreeCost] bit NULL DEFAULT 0,
+    [ContCode] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DisplayName] nvarchar(250) NULL,
+    [DocumentClassification] tinyint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [EmpBank] nvarchar(max) NULL,
+    [EmpBankNo] nvarchar(max) NULL,
+    [EmpBioID] nvarchar(max) NULL,
+    [EmpDateStart] date NULL,
+    [EmpDepart] nvarchar(max) NULL,
+    [EmpHoures] decimal(18,3) NULL DEFAULT 0,
+    [EmpHouresMoratab] decimal(18,3) NULL DEFAULT 0,
+    [EmpHouresPlusMoratab] decimal(18,3) NULL DEFAULT 0,
+    [EmpIdNo] nvarchar(max) NULL,
+    [EmpMoratab] decimal(18,3) NULL DEFAULT 0,
+    [EmpNickName] nvarchar(max) NULL,
+    [EmpNote] nvarchar(max) NULL,
+    [EmpPayrollActive] int NULL DEFAULT 0,
+    [EmpPayrollGroup] nvarchar(100) NULL,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [HajezDocumentType] bigint NULL DEFAULT 0,
+    [HajezID] bigint NULL DEFAULT 0,
+    [HasChildren] bit NULL DEFAULT 0,
+    [HideTree] bit NULL DEFAULT 0,
+    [IsDa] bit NULL DEFAULT 0,
+    [IsMa] bit NULL DEFAULT 0,
+    [MarbleWasteExpenseTreeID] bigint NULL DEFAULT 0,
+    [MatchScore] nvarchar(250) NULL,
+    [MelsavelFirstDa] decimal(18,3) NULL DEFAULT 0,
+    [MelsavelFirstMa] decimal(18,3) NULL DEFAULT 0,
+    [MetricValue] decimal(18,3) NULL DEFAULT 0,
+    [MobileNo] nvarchar(250) NULL,
+    [MovementLines] nvarchar(250) NULL,
+    [Name] nvarchar(250) NULL,
+    [Number] bigint NULL DEFAULT 0,
+    [ParentID] bigint NULL DEFAULT 0,
+    [ParentName] nvarchar(250) NULL,
+    [PayrollGroup] nvarchar(100) NULL,
+    [RealCheckOutDate] datetime NULL,
+    [RoomStatus] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [TreeAddress] nvarchar(max) NULL,
+    [TreeCity] nvarchar(250) NULL,
+    [TreeCostID] bigint NULL DEFAULT 0,
+    [TreeCurrID] bigint NULL DEFAULT 0,
+    [TreeDetails] nvarchar(max) NULL,
+    [TreeGroup] nvarchar(250) NULL,
+    [TreeID_1] bigint NULL DEFAULT 0,
+    [TreeIdNumber] bigint NULL DEFAULT 0,
+    [TreeIdType] bigint NULL DEFAULT 0,
+    [TreeLevel] bigint NULL DEFAULT 0,
+    [TreeLocation] nvarchar(250) NULL,
+    [TreeMelsavel] nvarchar(250) NULL,
+    [TreeName] nvarchar(250) NULL,
+    [TreeNat] nvarchar(250) NULL,
+    [TreeNote] nvarchar(max) NULL,
+    [TreeNum] nvarchar(250) NULL,
+    [TreeNumDoted] nvarchar(250) NULL,
+    [TreeParentID] bigint NULL DEFAULT 0,
+    [TreeParentName] nvarchar(250) NULL,
+    [TreeType] nvarchar(250) NULL,
+    [WelvezoDriverTreeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblTreeCost] (
+    [TreeCostID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [HideTreeCost] bit NULL DEFAULT 0,
+    [MatchScore] nvarchar(250) NULL,
+    [MobileNo] nvarchar(250) NULL,
+    [Name] nvarchar(250) NULL,
+    [Number] bigint NULL DEFAULT 0,
+    [ParentName] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [TreeCostName] nvarchar(max) NULL,
+    [TreeCostNo] decimal(18,3) NULL DEFAULT 0,
+    [TreeGroup] nvarchar(250) NULL,
+    [TreeID] bigint NULL DEFAULT 0,
+    [TreeLevel] bigint NULL DEFAULT 0,
+    [TreeMelsavel] nvarchar(250) NULL,
+    [TreeName] nvarchar(250) NULL,
+    [TreeNote] nvarchar(max) NULL,
+    [TreeNum] bigint NULL DEFAULT 0,
+    [TreeNumDoted] nvarchar(250) NULL,
+    [TreeParentID] bigint NULL DEFAULT 0,
+    [TreeType] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblTreeMelsavel] (
+    [AvgCurrSarf] decimal(18,3) NULL DEFAULT 0,
+    [CurrID] bigint NULL DEFAULT 0,
+    [REPEATABLEREAD] nvarchar(250) NULL,
+    [TreeCostID] bigint NULL DEFAULT 0,
+    [TreeCurrMelsavel] nvarchar(250) NULL,
+    [TreeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblTreeStatic] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AjezFaied] nvarchar(250) NULL,
+    [CardMasrof] nvarchar(250) NULL,
+    [EradCard] nvarchar(250) NULL,
+    [EradKhazena] nvarchar(250) NULL,
+    [Khasara] nvarchar(250) NULL,
+    [Loss] nvarchar(250) NULL,
+    [Profit] nvarchar(250) NULL,
+    [Rebah] nvarchar(250) NULL,
+    [TreeID_AjezFaied] bigint NULL DEFAULT 0,
+    [TreeID_AjezFaiedStore] bigint NULL DEFAULT 0,
+    [TreeID_AlamalCost] bigint NULL DEFAULT 0,
+    [TreeID_AlfealyaCost] bigint NULL DEFAULT 0,
+    [TreeID_AlKhasmAlMasmoh] bigint NULL DEFAULT 0,
+    [TreeID_AlKhasmAlMoktasab] bigint NULL DEFAULT 0,
+    [TreeID_AlKhasmAlMoktasab1] bigint NULL DEFAULT 0,
+    [TreeID_AlmohamalaCost] bigint NULL DEFAULT 0,
+    [TreeID_AlmoqadaraCost] bigint NULL DEFAULT 0,
+    [TreeID_Alrebah] bigint NULL DEFAULT 0,
+    [TreeID_AltamCost] bigint NULL DEFAULT 0,
+    [TreeID_Bank] bigint NULL DEFAULT 0,
+    [TreeID_CardKhazena] bigint NULL DEFAULT 0,
+    [TreeID_CardMasrof] bigint NULL DEFAULT 0,
+    [TreeID_CostSale] bigint NULL DEFAULT 0,
+    [TreeID_CurrencyKhasara] bigint NULL DEFAULT 0,
+    [TreeID_CurrencyRebah] bigint NULL DEFAULT 0,
+    [TreeID_Customer] bigint NULL DEFAULT 0,
+    [TreeID_Employee] bigint NULL DEFAULT 0,
+    [TreeID_EradCard] bigint NULL DEFAULT 0,
+    [TreeID_EradKhazena] bigint NULL DEFAULT 0,
+    [TreeID_HospitalDoctorNisba] bigint NULL DEFAULT 0,
+    [TreeID_HospitalEiada] bigint NULL DEFAULT 0,
+    [TreeID_Khazena] bigint NULL DEFAULT 0,
+    [TreeID_Makhzon] bigint NULL DEFAULT 0,
+    [TreeID_MakhzonFirst] bigint NULL DEFAULT 0,
+    [TreeID_MakhzonLast] bigint NULL DEFAULT 0,
+    [TreeID_Mandob] bigint NULL DEFAULT 0,
+    [TreeID_MandobMasrof] bigint NULL DEFAULT 0,
+    [TreeID_MardodPay] bigint NULL DEFAULT 0,
+    [TreeID_MardodShra] bigint NULL DEFAULT 0,
+    [TreeID_Masrof] bigint NULL DEFAULT 0,
+    [TreeID_MawadCost] bigint NULL DEFAULT 0,
+    [TreeID_Moratabat] bigint NULL DEFAULT 0,
+    [TreeID_OtherDaen] bigint NULL DEFAULT 0,
+    [TreeID_OtherMaden] bigint NULL DEFAULT 0,
+    [TreeID_Supplier] bigint NULL DEFAULT 0,
+    [TreeID_TahtAltashgelCost] bigint NULL DEFAULT 0,
+    [TreeID_TotalPay] bigint NULL DEFAULT 0,
+    [TreeID_TotalShra] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblUnity] (
+    [Aladad] nvarchar(250) NULL,
+    [DocumentDateTaslem] nvarchar(250) NULL,
+    [DocumentNo] nvarchar(200) NULL,
+    [EstehqaqDate] datetime NULL,
+    [Factor] decimal(18,3) NULL DEFAULT 0,
+    [IsDefault] bit NULL DEFAULT 0,
+    [ItemID] bigint NULL DEFAULT 0,
+    [ItemMelsavel] nvarchar(250) NULL,
+    [Position] nvarchar(250) NULL,
+    [Price] decimal(18,3) NULL DEFAULT 0,
+    [QaidID] bigint NULL DEFAULT 0,
+    [UnitCount] bigint NULL DEFAULT 0,
+    [UnitDefult] bigint NULL DEFAULT 0,
+    [UnitID] bigint NULL DEFAULT 0,
+    [UnitKmia] decimal(18,3) NULL DEFAULT 0,
+    [UnitName] nvarchar(max) NULL,
+    [UnitSar] decimal(18,3) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblUser] (
+    [UserNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Allowed] bit NULL DEFAULT 0,
+    [BranchID] bigint NULL DEFAULT 0,
+    [CardKhazenaID] bigint NULL DEFAULT 0,
+    [DocNo] bigint NULL DEFAULT 0,
+    [EndSession] bigint NULL DEFAULT 0,
+    [GroupNo] bigint NULL DEFAULT 0,
+    [HomeBranchID] bigint NULL DEFAULT 0,
+    [IsShiftEmployee] int NULL DEFAULT 0,
+    [KhazenaID] bigint NULL DEFAULT 0,
+    [MaxDiscountPercent] decimal(18,3) NULL DEFAULT 0,
+    [PaletteName] nvarchar(250) NULL,
+    [PermissionInstanceID] uniqueidentifier NULL,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [PrincipalType] bigint NULL DEFAULT 0,
+    [ResourceKey] nvarchar(250) NULL,
+    [SkinName] nvarchar(250) NULL,
+    [StoreID] bigint NULL DEFAULT 0,
+    [TreeCostID] bigint NULL DEFAULT 0,
+    [UserName] nvarchar(250) NULL,
+    [UserPassword] nvarchar(250) NULL,
+    [UserSarType] bigint NULL DEFAULT 0,
+    [UserSingPath] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblUserActiveSession] (
+    [ComputerName] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(0) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SessionID] bigint NULL DEFAULT 0,
+    [StartedUtc] datetime NULL,
+    [UserNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblUserBranch] (
+    [BranchID] bigint NULL DEFAULT 0,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [IsDefault] bit NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblUserHitory] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ComputerName] nvarchar(250) NULL,
+    [DayName] nvarchar(250) NULL,
+    [DocumentID] bigint NULL DEFAULT 0,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [EventDate] datetime NULL,
+    [EventTime] datetime NULL,
+    [HarakaType] nvarchar(250) NULL,
+    [HarakaWasf] nvarchar(250) NULL,
+    [UserNo] bigint NULL DEFAULT 0,
+    [VerNumber] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblUserScreenOption] (
+    [Del] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [OptionKey] nvarchar(250) NULL,
+    [OptionValue] decimal(18,3) NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [ScreenKey] nvarchar(250) NULL,
+    [UserNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblVelratoBranchCardBefore] (
+    [CardId] bigint NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
+    [Name] nvarchar(250) NULL,
+    [ValueBin] varbinary(max) NULL,
+    [ValueTxt] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblVelratoBranchOutbox] (
+    [BuiltChangeNo] bigint NULL DEFAULT 0,
+    [ChangeNo] bigint NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
+    [Frozen] bit NULL DEFAULT 0,
+    [Gen] int NULL DEFAULT 0,
+    [Hash] nvarchar(250) NULL,
+    [KeyId] bigint NULL DEFAULT 0,
+    [LastUtc] datetime2 NULL,
+    [ReadyUtc] datetime2 NULL,
+    [Reason] varchar(40) NULL,
+    [Ref] varchar(24) NULL,
+    [SendState] nvarchar(250) NULL,
+    [State] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblVelratoBranchSeedState] (
+    [LoginName] nvarchar(250) NULL,
+    [RegistryDatabase] nvarchar(128) NULL,
+    [RollbackBackupPath] nvarchar(250) NULL,
+    [RollbackMadeUtc] datetime2 NULL,
+    [SecondBackupPath] nvarchar(250) NULL,
+    [SeedBackupFile] nvarchar(400) NULL,
+    [SeedId] uniqueidentifier NULL,
+    [SeedProgramVersion] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblVelratoBranchSeedTouch] (
+    [Action] char(1) NULL,
+    [BeforePrint] char(64) NULL,
+    [Family] nvarchar(250) NULL,
+    [HeaderKey] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblVelratoBranchServer] (
+    [BranchID] bigint NULL DEFAULT 0,
+    [BranchName] nvarchar(250) NULL,
+    [CompanyBusinessId] nvarchar(100) NULL,
+    [CompanyDatabase] nvarchar(128) NULL,
+    [CompanyEngine] nvarchar(256) NULL,
+    [CompanyLogin] nvarchar(128) NULL,
+    [CompanyPassword] nvarchar(250) NULL,
+    [EsalWatermark] bigint NULL DEFAULT 0,
+    [FatoraWatermark] bigint NULL DEFAULT 0,
+    [FinancialTxnWatermark] bigint NULL DEFAULT 0,
+    [Id] tinyint NULL DEFAULT 0,
+    [LastRefreshUtc] datetime2 NULL,
+    [ProgramVersion] nvarchar(250) NULL,
+    [QaidWatermark] bigint NULL DEFAULT 0,
+    [SeedBackupFinishedUtc] datetime2 NULL,
+    [SeededUtc] datetime2 NULL,
+    [State] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblVelratoInvoiceAdmission] (
+    [DocumentType] bigint NULL DEFAULT 0,
+    [EnterNo] bigint NULL DEFAULT 0,
+    [InvoiceNumber] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblVelratoServiceJob] (
+    [JobID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Attempts] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DurationMs] nvarchar(250) NULL,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [FinishedUtc] datetime NULL,
+    [Kind] bigint NULL DEFAULT 0,
+    [LeaseOwner] nvarchar(250) NULL,
+    [LeaseToken] nvarchar(250) NULL,
+    [LeaseUntilUtc] datetime NULL,
+    [MaxAttempts] nvarchar(250) NULL,
+    [NotBeforeUtc] datetime NULL,
+    [PayloadText] nvarchar(max) NULL,
+    [Priority] bigint NULL DEFAULT 0,
+    [RequestedByMachine] nvarchar(250) NULL,
+    [RequestedByUser] nvarchar(250) NULL,
+    [RequestedUtc] datetime2 NULL,
+    [ResultCode] varchar(64) NULL,
+    [ResultText] nvarchar(max) NULL,
+    [RowsAffected] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [ScopeKey] nvarchar(250) NULL,
+    [StartedUtc] datetime NULL,
+    [State] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblVelratoServiceJobKind] (
+    [AllowedHourFrom] bit NULL DEFAULT 0,
+    [AllowedHourTo] bit NULL DEFAULT 0,
+    [Caption] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [Enabled] nvarchar(250) NULL,
+    [IntervalMinutes] bigint NULL DEFAULT 0,
+    [Kind] bigint NULL DEFAULT 0,
+    [LastResult] nvarchar(250) NULL,
+    [LastRunUtc] datetime NULL,
+    [NextRunUtc] datetime NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblVelratoServiceJobWorker] (
+    [Del] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [HeartbeatUtc] datetime NULL,
+    [HostMode] nvarchar(250) NULL,
+    [Owner] nvarchar(250) NULL,
+    [StatusLine] nvarchar(250) NULL,
+    [Token] nvarchar(250) NULL,
+    [UntilUtc] datetime NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblWelvezoDriver] (
+    [WelvezoDriverID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [WelvezoDriverName] nvarchar(250) NULL,
+    [WelvezoDriverNo] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblWelvezoNaqlCity] (
+    [WelvezoNaqlCityID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WelvezoNaqlCityName] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblWelvezoNaqlList] (
+    [WelvezoNaqlListID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [WelvezoHajezType] bigint NULL DEFAULT 0,
+    [WelvezoNaqlListName] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblWelvezoNaqlListPrice] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WelvezoHajezKmia] nvarchar(250) NULL,
+    [WelvezoNaqlCityID] bigint NULL DEFAULT 0,
+    [WelvezoNaqlListID] bigint NULL DEFAULT 0,
+    [WelvezoNaqlQema] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblWhatsAppAutomationRule] (
+    [CreatedByUser] nvarchar(250) NULL,
+    [IsEnabled] bit NULL DEFAULT 0,
+    [RuleCode] nvarchar(250) NULL,
+    [TemplateCode] nvarchar(250) NULL,
+    [TemplateId] bigint NULL DEFAULT 0,
+    [TriggerCode] nvarchar(250) NULL,
+    [UpdatedAtUtc] datetime NULL,
+    [UpdatedByUser] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblWhatsAppBatch] (
+    [BatchId] bigint NULL DEFAULT 0,
+    [CancellationRequested] bigint NULL DEFAULT 0,
+    [CompletedUtc] datetime NULL,
+    [CreatedBy] nvarchar(100) NULL,
+    [CreatedDeviceFingerprint] nvarchar(250) NULL,
+    [CreatedUtc] datetime2 NULL,
+    [DelayMaxSeconds] bigint NULL DEFAULT 0,
+    [DelayMinSeconds] bigint NULL DEFAULT 0,
+    [PauseEveryCount] bigint NULL DEFAULT 0,
+    [PauseMaxSeconds] bigint NULL DEFAULT 0,
+    [PauseMinSeconds] bigint NULL DEFAULT 0,
+    [PauseRequested] bigint NULL DEFAULT 0,
+    [READCOMMITTED] nvarchar(250) NULL,
+    [RetryDefiniteFailures] nvarchar(250) NULL,
+    [RowVersion] nvarchar(250) NULL,
+    [StartedUtc] datetime NULL,
+    [ValidateNumbers] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblWhatsAppConsent] (
+    [AccountId] bigint NULL DEFAULT 0,
+    [ConsentId] bigint NULL DEFAULT 0,
+    [ConsentStatus] nvarchar(250) NULL,
+    [CreatedAtUtc] datetime NULL,
+    [CreatedByUser] nvarchar(250) NULL,
+    [Evidence] nvarchar(250) NULL,
+    [EvidenceAtUtc] datetime NULL,
+    [RecipientE164] nvarchar(250) NULL,
+    [RowVersion] nvarchar(250) NULL,
+    [UpdatedAtUtc] datetime NULL,
+    [UpdatedByUser] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblWhatsAppDeviceConfig] (
+    [ConnectedNumber] bigint NULL DEFAULT 0,
+    [CreatedAtUtc] datetime NULL,
+    [CreatedByUser] nvarchar(250) NULL,
+    [DeviceConfigId] bigint NULL DEFAULT 0,
+    [DeviceFingerprint] nvarchar(250) NULL,
+    [DeviceMode] bigint NULL DEFAULT 0,
+    [DispatcherFingerprint] nvarchar(250) NULL,
+    [IsEnabled] bit NULL DEFAULT 0,
+    [OriginalFingerprint] nvarchar(250) NULL,
+    [PendingLocalCleanupSessionId] bigint NULL DEFAULT 0,
+    [PendingRemoteCleanupSessionId] bigint NULL DEFAULT 0,
+    [RowVersion] nvarchar(250) NULL,
+    [SessionId] bigint NULL DEFAULT 0,
+    [SessionStatus] nvarchar(250) NULL,
+    [UpdatedAtUtc] datetime NULL,
+    [UpdatedByUser] nvarchar(250) NULL,
+    [WorkerLeaseActive] nvarchar(250) NULL,
+    [WorkerLeaseExpiresAtUtc] datetime NULL,
+    [WorkerLeaseOwner] nvarchar(250) NULL,
+    [WorkerLeaseToken] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblWhatsAppMediaBlob] (
+    [MediaBlobId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BatchId] bigint NULL DEFAULT 0,
+    [CompletedUtc] datetime NULL,
+    [MimeType] bigint NULL DEFAULT 0,
+    [RetainUntilUtc] datetime NULL,
+    [SafeFileName] nvarchar(250) NULL,
+    [Sha256] nvarchar(250) NULL,
+    [SizeBytes] bigint NULL DEFAULT 0,
+    [TemporaryBytes] varbinary(max) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblWhatsAppOutbox] (
+    [OutboxId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AssignedDispatcherFingerprint] nvarchar(250) NULL,
+    [AttemptCount] bigint NULL DEFAULT 0,
+    [BatchId] bigint NULL DEFAULT 0,
+    [CancellationRequested] nvarchar(250) NULL,
+    [CancellationRequestedAtUtc] datetime NULL,
+    [CancellationRequestedByUser] nvarchar(250) NULL,
+    [CompletedAtUtc] datetime NULL,
+    [CreatedAtUtc] datetime NULL,
+    [CreatedByUser] nvarchar(250) NULL,
+    [CreatedDeviceFingerprint] nvarchar(250) NULL,
+    [CreatedUtc] datetime2 NULL,
+    [DiagnosticCode] nvarchar(250) NULL,
+    [IsPaused] bit NULL DEFAULT 0,
+    [JobLeaseExpiresAtUtc] datetime NULL,
+    [JobLeaseOwner] nvarchar(250) NULL,
+    [JobLeaseToken] nvarchar(250) NULL,
+    [JobStatus] nvarchar(250) NULL,
+    [MessageKind] bigint NULL DEFAULT 0,
+    [MessageText] nvarchar(max) NULL,
+    [NextAttemptAtUtc] datetime NULL,
+    [ProviderMessageId] bigint NULL DEFAULT 0,
+    [ProviderStatus] nvarchar(250) NULL,
+    [RecipientE164] nvarchar(250) NULL,
+    [RequestId] uniqueidentifier NULL,
+    [SessionId] bigint NULL DEFAULT 0,
+    [SourceId] bigint NULL DEFAULT 0,
+    [SourceKind] nvarchar(50) NULL,
+    [UpdatedAtUtc] datetime NULL,
+    [UpdatedByUser] nvarchar(250) NULL,
+    [UserMessage] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblWhatsAppOutboxAttachment] (
+    [AttachmentId] bigint NULL DEFAULT 0,
+    [AttachmentKind] bigint NULL DEFAULT 0,
+    [MediaBlobId] bigint NULL DEFAULT 0,
+    [MimeType] bigint NULL DEFAULT 0,
+    [OutboxId] bigint NULL DEFAULT 0,
+    [PurgedAtUtc] datetime NULL,
+    [RetainUntilUtc] datetime NULL,
+    [SafeFileName] nvarchar(250) NULL,
+    [Sha256] nvarchar(250) NULL,
+    [SizeBytes] bigint NULL DEFAULT 0,
+    [TemporaryBytes] varbinary(max) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblWhatsAppOutboxEvent] (
+    [AttemptNo] bigint NULL DEFAULT 0,
+    [CreatedUtc] datetime2 NULL,
+    [DeviceFingerprint] nvarchar(250) NULL,
+    [DiagnosticCode] nvarchar(250) NULL,
+    [EventId] bigint NULL DEFAULT 0,
+    [NextStatus] nvarchar(250) NULL,
+    [OutboxId] bigint NULL DEFAULT 0,
+    [PreviousStatus] nvarchar(250) NULL,
+    [ProviderMessageId] bigint NULL DEFAULT 0,
+    [UserId] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblWhatsAppTemplate] (
+    [CreatedByUser] nvarchar(250) NULL,
+    [IsActive] bit NULL DEFAULT 0,
+    [TemplateBody] nvarchar(max) NULL,
+    [TemplateCode] nvarchar(250) NULL,
+    [TemplateName] nvarchar(250) NULL,
+    [UpdatedAtUtc] datetime NULL,
+    [UpdatedByUser] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblWorkspaceGroupHomeSection] (
+    [Collapsed] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [GroupNo] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SectionKey] nvarchar(250) NULL
+)
+GO
+
+-- Document number tables: a row per document, its identity is the next number (SilaBookService.NumberingTableBase).
+CREATE TABLE [dbo].[TblFatoraPayNo] (
+    [FatoraID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblFatoraShraNo] (
+    [FatoraID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblFatoraReturnPayNo] (
+    [FatoraID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblFatoraReturnShraNo] (
+    [FatoraID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblFatoraTempPayNo] (
+    [FatoraID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblFatoraFirstNo] (
+    [FatoraID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblFatoraJardNo] (
+    [FatoraID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblFatoraStoreNo] (
+    [FatoraID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblFatoraTempShraNo] (
+    [FatoraID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblFatoraEntajNo] (
+    [FatoraID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblFatoraSarfNo] (
+    [FatoraID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblFatoraEstelamNo] (
+    [FatoraID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblFatoraGarmetraPayNo] (
+    [FatoraID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblFatoraGarmetraShraNo] (
+    [FatoraID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblFatoraJardMemoNo] (
+    [FatoraID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblFatoraRfqNo] (
+    [FatoraID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblKhedmaNo] (
+    [FatoraID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblEsalQabdNo] (
+    [EsalID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblEsalSarfNo] (
+    [EsalID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblEsalTahweelNo] (
+    [EsalID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblCurrencyEsalShraNo] (
+    [EsalID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblCurrencyEsalPayNo] (
+    [EsalID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblEsalHajezNo] (
+    [EsalID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblQaidMalyNo] (
+    [QaidMalyID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblFinancialTxnNo] (
+    [FinancialTxnID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblTalabyaNo] (
+    [TalabyaID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblGarmetraAmalNo] (
+    [GarmetraAmalID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveUser] bigint NULL
+)
+GO
+
+-- ViewTree: each account with its ancestors by level. TreeID_n/TreeName_n hold the account at TreeLevel n-1 on the path
+-- from the root to the account (the account itself at its own level).
+CREATE VIEW [dbo].[ViewTree] AS
+WITH Chain AS (
+    SELECT t.TreeID AS LeafID, t.TreeID AS AncestorID, t.TreeParentID AS NextID, t.TreeLevel AS AncestorLevel, t.TreeName AS AncestorName, 0 AS Steps
+    FROM dbo.TblTree t
+    UNION ALL
+    SELECT c.LeafID, p.TreeID, p.TreeParentID, p.TreeLevel, p.TreeName, c.Steps + 1
+    FROM Chain c JOIN dbo.TblTree p ON p.TreeID = c.NextID
+    WHERE c.NextID <> 0 AND c.NextID <> c.AncestorID AND c.Steps < 12
+)
+SELECT t.TreeID, t.TreeParentID, t.TreeNum, t.TreeNumDoted, t.TreeName, t.TreeType, t.TreeLevel, t.TreeGroup, t.HideTree, t.Del,
+    MAX(CASE WHEN c.AncestorLevel = 0 THEN c.AncestorID END) AS TreeID_1,
+    MAX(CASE WHEN c.AncestorLevel = 1 THEN c.AncestorID END) AS TreeID_2,
+    MAX(CASE WHEN c.AncestorLevel = 2 THEN c.AncestorID END) AS TreeID_3,
+    MAX(CASE WHEN c.AncestorLevel = 3 THEN c.AncestorID END) AS TreeID_4,
+    MAX(CASE WHEN c.AncestorLevel = 4 THEN c.AncestorID END) AS TreeID_5,
+    MAX(CASE WHEN c.AncestorLevel = 5 THEN c.AncestorID END) AS TreeID_6,
+    MAX(CASE WHEN c.AncestorLevel = 6 THEN c.AncestorID END) AS TreeID_7,
+    MAX(CASE WHEN c.AncestorLevel = 7 THEN c.AncestorID END) AS TreeID_8,
+    MAX(CASE WHEN c.AncestorLevel = 8 THEN c.AncestorID END) AS TreeID_9,
+    MAX(CASE WHEN c.AncestorLevel = 9 THEN c.AncestorID END) AS TreeID_10,
+    MAX(CASE WHEN c.AncestorLevel = 0 THEN c.AncestorName END) AS TreeName_1,
+    MAX(CASE WHEN c.AncestorLevel = 1 THEN c.AncestorName END) AS TreeName_2,
+    MAX(CASE WHEN c.AncestorLevel = 2 THEN c.AncestorName END) AS TreeName_3,
+    MAX(CASE WHEN c.AncestorLevel = 3 THEN c.AncestorName END) AS TreeName_4,
+    MAX(CASE WHEN c.AncestorLevel = 4 THEN c.AncestorName END) AS TreeName_5,
+    MAX(CASE WHEN c.AncestorLevel = 5 THEN c.AncestorName END) AS TreeName_6,
+    MAX(CASE WHEN c.AncestorLevel = 6 THEN c.AncestorName END) AS TreeName_7,
+    MAX(CASE WHEN c.AncestorLevel = 7 THEN c.AncestorName END) AS TreeName_8,
+    MAX(CASE WHEN c.AncestorLevel = 8 THEN c.AncestorName END) AS TreeName_9,
+    MAX(CASE WHEN c.AncestorLevel = 9 THEN c.AncestorName END) AS TreeName_10
+FROM dbo.TblTree t JOIN Chain c ON c.LeafID = t.TreeID
+GROUP BY t.TreeID, t.TreeParentID, t.TreeNum, t.TreeNumDoted, t.TreeName, t.TreeType, t.TreeLevel, t.TreeGroup, t.HideTree, t.Del
+GO
