@@ -3,81 +3,6 @@
 -- A --[Table] line starts the block of that table. The block of TblItemGroupAndSheet (the old taxonomy bootstrap)
 -- stands just before the block of TblSecurity and is left out by the reader.
 
---[tblarchivegeneralevent]
-IF OBJECT_ID(N'dbo.tblarchivegeneralevent', N'U') IS NULL CREATE TABLE [dbo].[tblarchivegeneralevent] (
-    [Action] char(1) NULL,
-    [Description] nvarchar(max) NULL,
-    [FileID] bigint NULL DEFAULT 0,
-    [FolderID] bigint NULL DEFAULT 0,
-    [SaveUser] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.tblarchivegeneralevent', N'Action') IS NULL ALTER TABLE [dbo].[tblarchivegeneralevent] ADD [Action] char(1) NULL
-IF COL_LENGTH(N'dbo.tblarchivegeneralevent', N'Description') IS NULL ALTER TABLE [dbo].[tblarchivegeneralevent] ADD [Description] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.tblarchivegeneralevent', N'FileID') IS NULL ALTER TABLE [dbo].[tblarchivegeneralevent] ADD [FileID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.tblarchivegeneralevent', N'FolderID') IS NULL ALTER TABLE [dbo].[tblarchivegeneralevent] ADD [FolderID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.tblarchivegeneralevent', N'SaveUser') IS NULL ALTER TABLE [dbo].[tblarchivegeneralevent] ADD [SaveUser] bigint NULL DEFAULT 0
-
---[tblinventoryrevaluationaudit]
-IF OBJECT_ID(N'dbo.tblinventoryrevaluationaudit', N'U') IS NULL CREATE TABLE [dbo].[tblinventoryrevaluationaudit] (
-    [MovementID] bigint NULL DEFAULT 0,
-    [NewCostTotal] decimal(18,3) NULL DEFAULT 0,
-    [NewUnitCost] decimal(18,3) NULL DEFAULT 0,
-    [OccurredAt] datetime NULL,
-    [OldCostTotal] decimal(18,3) NULL DEFAULT 0,
-    [OldUnitCost] decimal(18,3) NULL DEFAULT 0,
-    [TriggerDocumentType] bigint NULL DEFAULT 0,
-    [TriggerFatoraID] bigint NULL DEFAULT 0,
-    [UserID] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.tblinventoryrevaluationaudit', N'MovementID') IS NULL ALTER TABLE [dbo].[tblinventoryrevaluationaudit] ADD [MovementID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.tblinventoryrevaluationaudit', N'NewCostTotal') IS NULL ALTER TABLE [dbo].[tblinventoryrevaluationaudit] ADD [NewCostTotal] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.tblinventoryrevaluationaudit', N'NewUnitCost') IS NULL ALTER TABLE [dbo].[tblinventoryrevaluationaudit] ADD [NewUnitCost] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.tblinventoryrevaluationaudit', N'OccurredAt') IS NULL ALTER TABLE [dbo].[tblinventoryrevaluationaudit] ADD [OccurredAt] datetime NULL
-IF COL_LENGTH(N'dbo.tblinventoryrevaluationaudit', N'OldCostTotal') IS NULL ALTER TABLE [dbo].[tblinventoryrevaluationaudit] ADD [OldCostTotal] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.tblinventoryrevaluationaudit', N'OldUnitCost') IS NULL ALTER TABLE [dbo].[tblinventoryrevaluationaudit] ADD [OldUnitCost] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.tblinventoryrevaluationaudit', N'TriggerDocumentType') IS NULL ALTER TABLE [dbo].[tblinventoryrevaluationaudit] ADD [TriggerDocumentType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.tblinventoryrevaluationaudit', N'TriggerFatoraID') IS NULL ALTER TABLE [dbo].[tblinventoryrevaluationaudit] ADD [TriggerFatoraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.tblinventoryrevaluationaudit', N'UserID') IS NULL ALTER TABLE [dbo].[tblinventoryrevaluationaudit] ADD [UserID] bigint NULL DEFAULT 0
-
---[tbllabspecimenno]
-IF OBJECT_ID(N'dbo.tbllabspecimenno', N'U') IS NULL CREATE TABLE [dbo].[tbllabspecimenno] (
-    [SaveUser] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.tbllabspecimenno', N'SaveUser') IS NULL ALTER TABLE [dbo].[tbllabspecimenno] ADD [SaveUser] bigint NULL DEFAULT 0
-
---[tblmanufacturingoperationaudit]
-IF OBJECT_ID(N'dbo.tblmanufacturingoperationaudit', N'U') IS NULL CREATE TABLE [dbo].[tblmanufacturingoperationaudit] (
-    [AfterSnapshot] nvarchar(250) NULL,
-    [BeforeSnapshot] nvarchar(250) NULL,
-    [DocumentType] bigint NULL DEFAULT 0,
-    [FatoraID] bigint NULL DEFAULT 0,
-    [OccurredAt] datetime NULL,
-    [Operation] nvarchar(16) NULL,
-    [UserID] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.tblmanufacturingoperationaudit', N'AfterSnapshot') IS NULL ALTER TABLE [dbo].[tblmanufacturingoperationaudit] ADD [AfterSnapshot] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.tblmanufacturingoperationaudit', N'BeforeSnapshot') IS NULL ALTER TABLE [dbo].[tblmanufacturingoperationaudit] ADD [BeforeSnapshot] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.tblmanufacturingoperationaudit', N'DocumentType') IS NULL ALTER TABLE [dbo].[tblmanufacturingoperationaudit] ADD [DocumentType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.tblmanufacturingoperationaudit', N'FatoraID') IS NULL ALTER TABLE [dbo].[tblmanufacturingoperationaudit] ADD [FatoraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.tblmanufacturingoperationaudit', N'OccurredAt') IS NULL ALTER TABLE [dbo].[tblmanufacturingoperationaudit] ADD [OccurredAt] datetime NULL
-IF COL_LENGTH(N'dbo.tblmanufacturingoperationaudit', N'Operation') IS NULL ALTER TABLE [dbo].[tblmanufacturingoperationaudit] ADD [Operation] nvarchar(16) NULL
-IF COL_LENGTH(N'dbo.tblmanufacturingoperationaudit', N'UserID') IS NULL ALTER TABLE [dbo].[tblmanufacturingoperationaudit] ADD [UserID] bigint NULL DEFAULT 0
-
---[tblmedicalmedicationevent]
-IF OBJECT_ID(N'dbo.tblmedicalmedicationevent', N'U') IS NULL CREATE TABLE [dbo].[tblmedicalmedicationevent] (
-    [CreatedAt] datetime2 NULL,
-    [CreatedBy] nvarchar(100) NULL,
-    [EventType] nvarchar(40) NULL,
-    [NewStatus] nvarchar(250) NULL,
-    [OldStatus] nvarchar(250) NULL,
-    [PrescriptionID] bigint NULL DEFAULT 0,
-    [Reason] varchar(40) NULL,
-    [ScheduleID] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.tblmedicalmedicationevent', N'CreatedAt') IS NULL ALTER TABLE [dbo].[tblmedicalmedicationevent] ADD [CreatedAt] datetime2 NULL
-IF COL_LENGTH(N'dbo.tblmedicalmedicationevent', N'CreatedBy') IS NULL ALTER TABLE [dbo].[tblmedicalmedicationevent] ADD [CreatedBy] nvarchar(100) NULL
-IF COL_LENGTH(N'dbo.tblmedicalmedicationevent', N'EventType') IS NULL ALTER TABLE [dbo].[tblmedicalmedicationevent] ADD [EventType] nvarchar(40) NULL
-IF COL_LENGTH(N'dbo.tblmedicalmedicationevent', N'NewStatus') IS NULL ALTER TABLE [dbo].[tblmedicalmedicationevent] ADD [NewStatus] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.tblmedicalmedicationevent', N'OldStatus') IS NULL ALTER TABLE [dbo].[tblmedicalmedicationevent] ADD [OldStatus] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.tblmedicalmedicationevent', N'PrescriptionID') IS NULL ALTER TABLE [dbo].[tblmedicalmedicationevent] ADD [PrescriptionID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.tblmedicalmedicationevent', N'Reason') IS NULL ALTER TABLE [dbo].[tblmedicalmedicationevent] ADD [Reason] varchar(40) NULL
-IF COL_LENGTH(N'dbo.tblmedicalmedicationevent', N'ScheduleID') IS NULL ALTER TABLE [dbo].[tblmedicalmedicationevent] ADD [ScheduleID] bigint NULL DEFAULT 0
-
 --[TblAccountTransaction]
 IF OBJECT_ID(N'dbo.TblAccountTransaction', N'U') IS NULL CREATE TABLE [dbo].[TblAccountTransaction] (
     [AccountTreeID] bigint NULL DEFAULT 0,
@@ -122,6 +47,9 @@ IF OBJECT_ID(N'dbo.TblAccountTxnCategory', N'U') IS NULL CREATE TABLE [dbo].[Tbl
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
     [SortOrder] int NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblAccountTxnCategory', N'CategoryName') IS NULL ALTER TABLE [dbo].[TblAccountTxnCategory] ADD [CategoryName] nvarchar(250) NULL
@@ -132,6 +60,9 @@ IF COL_LENGTH(N'dbo.TblAccountTxnCategory', N'DeleteUser') IS NULL ALTER TABLE [
 IF COL_LENGTH(N'dbo.TblAccountTxnCategory', N'EditDate') IS NULL ALTER TABLE [dbo].[TblAccountTxnCategory] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblAccountTxnCategory', N'EditTime') IS NULL ALTER TABLE [dbo].[TblAccountTxnCategory] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblAccountTxnCategory', N'EditUser') IS NULL ALTER TABLE [dbo].[TblAccountTxnCategory] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblAccountTxnCategory', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblAccountTxnCategory] ADD [SaveDate] date NULL
+IF COL_LENGTH(N'dbo.TblAccountTxnCategory', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblAccountTxnCategory] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblAccountTxnCategory', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblAccountTxnCategory] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblAccountTxnCategory', N'SortOrder') IS NULL ALTER TABLE [dbo].[TblAccountTxnCategory] ADD [SortOrder] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblAccountTxnCategory', N'TreeID') IS NULL ALTER TABLE [dbo].[TblAccountTxnCategory] ADD [TreeID] bigint NULL DEFAULT 0
 
@@ -221,6 +152,19 @@ IF COL_LENGTH(N'dbo.TblArchiveFileMetadata', N'NormalizedText') IS NULL ALTER TA
 IF COL_LENGTH(N'dbo.TblArchiveFileMetadata', N'StorageKind') IS NULL ALTER TABLE [dbo].[TblArchiveFileMetadata] ADD [StorageKind] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblArchiveFileMetadata', N'Title') IS NULL ALTER TABLE [dbo].[TblArchiveFileMetadata] ADD [Title] nvarchar(250) NULL
 
+--[TblArchiveGeneralEvent]
+IF OBJECT_ID(N'dbo.TblArchiveGeneralEvent', N'U') IS NULL CREATE TABLE [dbo].[TblArchiveGeneralEvent] (
+    [Action] char(1) NULL,
+    [Description] nvarchar(max) NULL,
+    [FileID] bigint NULL DEFAULT 0,
+    [FolderID] bigint NULL DEFAULT 0,
+    [SaveUser] bigint NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblArchiveGeneralEvent', N'Action') IS NULL ALTER TABLE [dbo].[TblArchiveGeneralEvent] ADD [Action] char(1) NULL
+IF COL_LENGTH(N'dbo.TblArchiveGeneralEvent', N'Description') IS NULL ALTER TABLE [dbo].[TblArchiveGeneralEvent] ADD [Description] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblArchiveGeneralEvent', N'FileID') IS NULL ALTER TABLE [dbo].[TblArchiveGeneralEvent] ADD [FileID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblArchiveGeneralEvent', N'FolderID') IS NULL ALTER TABLE [dbo].[TblArchiveGeneralEvent] ADD [FolderID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblArchiveGeneralEvent', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblArchiveGeneralEvent] ADD [SaveUser] bigint NULL DEFAULT 0
+
 --[TblArchiveIndexJob]
 IF OBJECT_ID(N'dbo.TblArchiveIndexJob', N'U') IS NULL CREATE TABLE [dbo].[TblArchiveIndexJob] (
     [ContentHash] nvarchar(250) NULL,
@@ -256,12 +200,12 @@ IF COL_LENGTH(N'dbo.TblArchiveIndexJob', N'UpdatedAt') IS NULL ALTER TABLE [dbo]
 
 --[TblArchiveSearchPart]
 IF OBJECT_ID(N'dbo.TblArchiveSearchPart', N'U') IS NULL CREATE TABLE [dbo].[TblArchiveSearchPart] (
+    [PartID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Confidence] nvarchar(250) NULL,
     [IsOcr] bit NULL DEFAULT 0,
     [JobID] bigint NULL DEFAULT 0,
     [Location] nvarchar(250) NULL,
     [OriginalText] nvarchar(max) NULL,
-    [PartID] bigint NULL DEFAULT 0,
     [Position] nvarchar(250) NULL,
     [SearchText] nvarchar(max) NULL)
 IF COL_LENGTH(N'dbo.TblArchiveSearchPart', N'Confidence') IS NULL ALTER TABLE [dbo].[TblArchiveSearchPart] ADD [Confidence] nvarchar(250) NULL
@@ -269,7 +213,6 @@ IF COL_LENGTH(N'dbo.TblArchiveSearchPart', N'IsOcr') IS NULL ALTER TABLE [dbo].[
 IF COL_LENGTH(N'dbo.TblArchiveSearchPart', N'JobID') IS NULL ALTER TABLE [dbo].[TblArchiveSearchPart] ADD [JobID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblArchiveSearchPart', N'Location') IS NULL ALTER TABLE [dbo].[TblArchiveSearchPart] ADD [Location] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblArchiveSearchPart', N'OriginalText') IS NULL ALTER TABLE [dbo].[TblArchiveSearchPart] ADD [OriginalText] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblArchiveSearchPart', N'PartID') IS NULL ALTER TABLE [dbo].[TblArchiveSearchPart] ADD [PartID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblArchiveSearchPart', N'Position') IS NULL ALTER TABLE [dbo].[TblArchiveSearchPart] ADD [Position] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblArchiveSearchPart', N'SearchText') IS NULL ALTER TABLE [dbo].[TblArchiveSearchPart] ADD [SearchText] nvarchar(max) NULL
 
@@ -474,7 +417,7 @@ IF OBJECT_ID(N'dbo.TblCrmAccess', N'U') IS NULL CREATE TABLE [dbo].[TblCrmAccess
     [CanSend] bit NULL DEFAULT 0,
     [Enabled] bigint NULL DEFAULT 0,
     [RoleCode] nvarchar(250) NULL,
-    [RowVersion] nvarchar(250) NULL,
+    [RowVersion] rowversion NOT NULL,
     [TeamId] bigint NULL DEFAULT 0,
     [UserNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblCrmAccess', N'CanAmounts') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [CanAmounts] bit NULL DEFAULT 0
@@ -484,7 +427,7 @@ IF COL_LENGTH(N'dbo.TblCrmAccess', N'CanExport') IS NULL ALTER TABLE [dbo].[TblC
 IF COL_LENGTH(N'dbo.TblCrmAccess', N'CanSend') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [CanSend] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmAccess', N'Enabled') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [Enabled] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmAccess', N'RoleCode') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [RoleCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [RowVersion] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblCrmAccess', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [RowVersion] rowversion NOT NULL
 IF COL_LENGTH(N'dbo.TblCrmAccess', N'TeamId') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [TeamId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmAccess', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [UserNo] bigint NULL DEFAULT 0
 
@@ -503,7 +446,8 @@ IF OBJECT_ID(N'dbo.TblCrmActivity', N'U') IS NULL CREATE TABLE [dbo].[TblCrmActi
     [OwnerUser] nvarchar(250) NULL,
     [PartyId] bigint NULL DEFAULT 0,
     [Priority] bigint NULL DEFAULT 0,
-    [RowVersion] nvarchar(250) NULL,
+    [RowVersion] rowversion NOT NULL,
+    [Status] nvarchar(250) NULL,
     [UpdatedUtc] datetime2 NULL)
 IF COL_LENGTH(N'dbo.TblCrmActivity', N'AcknowledgedUtc') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [AcknowledgedUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblCrmActivity', N'ActivityTypeId') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [ActivityTypeId] bigint NULL DEFAULT 0
@@ -517,7 +461,8 @@ IF COL_LENGTH(N'dbo.TblCrmActivity', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmA
 IF COL_LENGTH(N'dbo.TblCrmActivity', N'OwnerUser') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [OwnerUser] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCrmActivity', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [PartyId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmActivity', N'Priority') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [Priority] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [RowVersion] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblCrmActivity', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [RowVersion] rowversion NOT NULL
+IF COL_LENGTH(N'dbo.TblCrmActivity', N'Status') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [Status] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCrmActivity', N'UpdatedUtc') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [UpdatedUtc] datetime2 NULL
 
 --[TblCrmCase]
@@ -531,7 +476,8 @@ IF OBJECT_ID(N'dbo.TblCrmCase', N'U') IS NULL CREATE TABLE [dbo].[TblCrmCase] (
     [OwnerUser] nvarchar(250) NULL,
     [PartyId] bigint NULL DEFAULT 0,
     [Priority] bigint NULL DEFAULT 0,
-    [ReopenCount] bigint NULL DEFAULT 0)
+    [ReopenCount] bigint NULL DEFAULT 0,
+    [Status] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblCrmCase', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [Archived] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCrmCase', N'CategoryId') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [CategoryId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmCase', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [CreatedUtc] datetime2 NULL
@@ -541,6 +487,7 @@ IF COL_LENGTH(N'dbo.TblCrmCase', N'OwnerUser') IS NULL ALTER TABLE [dbo].[TblCrm
 IF COL_LENGTH(N'dbo.TblCrmCase', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [PartyId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmCase', N'Priority') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [Priority] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmCase', N'ReopenCount') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [ReopenCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCrmCase', N'Status') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [Status] nvarchar(250) NULL
 
 --[TblCrmContact]
 IF OBJECT_ID(N'dbo.TblCrmContact', N'U') IS NULL CREATE TABLE [dbo].[TblCrmContact] (
@@ -573,7 +520,8 @@ IF OBJECT_ID(N'dbo.TblCrmDeal', N'U') IS NULL CREATE TABLE [dbo].[TblCrmDeal] (
     [QualifiedUtc] datetime NULL,
     [ResumeDate] datetime NULL,
     [SourceId] bigint NULL DEFAULT 0,
-    [StageId] bigint NULL DEFAULT 0)
+    [StageId] bigint NULL DEFAULT 0,
+    [Status] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblCrmDeal', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [Archived] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCrmDeal', N'ClosedUtc') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [ClosedUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblCrmDeal', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [CreatedUtc] datetime2 NULL
@@ -589,6 +537,7 @@ IF COL_LENGTH(N'dbo.TblCrmDeal', N'QualifiedUtc') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblCrmDeal', N'ResumeDate') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [ResumeDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblCrmDeal', N'SourceId') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [SourceId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmDeal', N'StageId') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [StageId] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCrmDeal', N'Status') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [Status] nvarchar(250) NULL
 
 --[TblCrmDocument]
 IF OBJECT_ID(N'dbo.TblCrmDocument', N'U') IS NULL CREATE TABLE [dbo].[TblCrmDocument] (
@@ -652,13 +601,13 @@ IF OBJECT_ID(N'dbo.TblCrmLookup', N'U') IS NULL CREATE TABLE [dbo].[TblCrmLookup
     [ColorKey] nvarchar(250) NULL,
     [Kind] bigint NULL DEFAULT 0,
     [Name] nvarchar(250) NULL,
-    [RowVersion] nvarchar(250) NULL,
+    [RowVersion] rowversion NOT NULL,
     [SortOrder] int NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblCrmLookup', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [Archived] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCrmLookup', N'ColorKey') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [ColorKey] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCrmLookup', N'Kind') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [Kind] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmLookup', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmLookup', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [RowVersion] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblCrmLookup', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [RowVersion] rowversion NOT NULL
 IF COL_LENGTH(N'dbo.TblCrmLookup', N'SortOrder') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [SortOrder] int NULL DEFAULT 0
 
 --[TblCrmMessage]
@@ -718,17 +667,18 @@ IF COL_LENGTH(N'dbo.TblCrmParty', N'TreeID') IS NULL ALTER TABLE [dbo].[TblCrmPa
 IF OBJECT_ID(N'dbo.TblCrmPreference', N'U') IS NULL CREATE TABLE [dbo].[TblCrmPreference] (
     [Kind] bigint NULL DEFAULT 0,
     [Name] nvarchar(250) NULL,
-    [RowVersion] nvarchar(250) NULL,
+    [RowVersion] rowversion NOT NULL,
     [UserNo] bigint NULL DEFAULT 0,
     [Value] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblCrmPreference', N'Kind') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [Kind] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmPreference', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmPreference', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [RowVersion] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblCrmPreference', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [RowVersion] rowversion NOT NULL
 IF COL_LENGTH(N'dbo.TblCrmPreference', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [UserNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmPreference', N'Value') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [Value] decimal(18,3) NULL DEFAULT 0
 
 --[TblCrmSettings]
 IF OBJECT_ID(N'dbo.TblCrmSettings', N'U') IS NULL CREATE TABLE [dbo].[TblCrmSettings] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [DefaultCreditDays] bigint NULL DEFAULT 0,
     [Enabled] nvarchar(250) NULL,
     [StaleDealDays] bigint NULL DEFAULT 0,
@@ -759,6 +709,7 @@ IF OBJECT_ID(N'dbo.TblCrmVisit', N'U') IS NULL CREATE TABLE [dbo].[TblCrmVisit] 
     [Notes] nvarchar(max) NULL,
     [PartyId] bigint NULL DEFAULT 0,
     [PhotoFileID] bigint NULL DEFAULT 0,
+    [Source] nvarchar(250) NULL,
     [UserNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblCrmVisit', N'ActivityId') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [ActivityId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInAccuracy') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInAccuracy] bit NULL DEFAULT 0
@@ -774,6 +725,7 @@ IF COL_LENGTH(N'dbo.TblCrmVisit', N'DistanceMeters') IS NULL ALTER TABLE [dbo].[
 IF COL_LENGTH(N'dbo.TblCrmVisit', N'Notes') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [Notes] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblCrmVisit', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [PartyId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmVisit', N'PhotoFileID') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [PhotoFileID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCrmVisit', N'Source') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [Source] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCrmVisit', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [UserNo] bigint NULL DEFAULT 0
 
 --[TblCurrency]
@@ -810,8 +762,8 @@ IF COL_LENGTH(N'dbo.TblCurrency', N'Sheet_EsalCurrID') IS NULL ALTER TABLE [dbo]
 
 --[TblCurrencyEsalCharge]
 IF OBJECT_ID(N'dbo.TblCurrencyEsalCharge', N'U') IS NULL CREATE TABLE [dbo].[TblCurrencyEsalCharge] (
+    [ChargeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Amount] decimal(18,3) NULL DEFAULT 0,
-    [ChargeID] bigint NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
@@ -819,10 +771,12 @@ IF OBJECT_ID(N'dbo.TblCurrencyEsalCharge', N'U') IS NULL CREATE TABLE [dbo].[Tbl
     [LoadOnCost] decimal(18,3) NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [PayTreeID] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
     [SortOrder] int NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblCurrencyEsalCharge', N'Amount') IS NULL ALTER TABLE [dbo].[TblCurrencyEsalCharge] ADD [Amount] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCurrencyEsalCharge', N'ChargeID') IS NULL ALTER TABLE [dbo].[TblCurrencyEsalCharge] ADD [ChargeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCurrencyEsalCharge', N'CurrID') IS NULL ALTER TABLE [dbo].[TblCurrencyEsalCharge] ADD [CurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCurrencyEsalCharge', N'CurrSarf') IS NULL ALTER TABLE [dbo].[TblCurrencyEsalCharge] ADD [CurrSarf] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCurrencyEsalCharge', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblCurrencyEsalCharge] ADD [DocumentType] bigint NULL DEFAULT 0
@@ -830,6 +784,9 @@ IF COL_LENGTH(N'dbo.TblCurrencyEsalCharge', N'EsalID') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblCurrencyEsalCharge', N'LoadOnCost') IS NULL ALTER TABLE [dbo].[TblCurrencyEsalCharge] ADD [LoadOnCost] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCurrencyEsalCharge', N'Note') IS NULL ALTER TABLE [dbo].[TblCurrencyEsalCharge] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblCurrencyEsalCharge', N'PayTreeID') IS NULL ALTER TABLE [dbo].[TblCurrencyEsalCharge] ADD [PayTreeID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCurrencyEsalCharge', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblCurrencyEsalCharge] ADD [SaveDate] date NULL
+IF COL_LENGTH(N'dbo.TblCurrencyEsalCharge', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblCurrencyEsalCharge] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblCurrencyEsalCharge', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblCurrencyEsalCharge] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCurrencyEsalCharge', N'SortOrder') IS NULL ALTER TABLE [dbo].[TblCurrencyEsalCharge] ADD [SortOrder] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCurrencyEsalCharge', N'TreeID') IS NULL ALTER TABLE [dbo].[TblCurrencyEsalCharge] ADD [TreeID] bigint NULL DEFAULT 0
 
@@ -927,7 +884,13 @@ IF OBJECT_ID(N'dbo.TblDoctorEncounter', N'U') IS NULL CREATE TABLE [dbo].[TblDoc
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AssessmentSummary] nvarchar(250) NULL,
     [ChiefComplaint] nvarchar(250) NULL,
+    [CompletedDate] date NULL,
+    [CompletedTime] time(7) NULL,
+    [CompletedUser] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
@@ -945,6 +908,7 @@ IF OBJECT_ID(N'dbo.TblDoctorEncounter', N'U') IS NULL CREATE TABLE [dbo].[TblDoc
     [ParentEncounterID] bigint NULL DEFAULT 0,
     [PatientInstructions] nvarchar(250) NULL,
     [PlanSummary] nvarchar(250) NULL,
+    [RowVersion] rowversion NOT NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -952,11 +916,18 @@ IF OBJECT_ID(N'dbo.TblDoctorEncounter', N'U') IS NULL CREATE TABLE [dbo].[TblDoc
     [SignedDate] datetime NULL,
     [SignedTime] datetime NULL,
     [SignedUser] nvarchar(250) NULL,
+    [Status] nvarchar(250) NULL,
     [SubjectiveSummary] nvarchar(250) NULL,
     [VersionNo] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'AssessmentSummary') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [AssessmentSummary] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'ChiefComplaint') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [ChiefComplaint] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'CompletedDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [CompletedDate] date NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'CompletedTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [CompletedTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'CompletedUser') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [CompletedUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'Del') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [Del] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [DeleteDate] date NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [DeleteTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [DeleteUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'DocNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [DocNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EditDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EditTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EditTime] time(7) NULL
@@ -974,6 +945,7 @@ IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'ObjectiveSummary') IS NULL ALTER TABL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'ParentEncounterID') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [ParentEncounterID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'PatientInstructions') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [PatientInstructions] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'PlanSummary') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [PlanSummary] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [RowVersion] rowversion NOT NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -981,6 +953,7 @@ IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SickNo') IS NULL ALTER TABLE [dbo].[T
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SignedDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [SignedDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SignedTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [SignedTime] datetime NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SignedUser') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [SignedUser] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'Status') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [Status] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SubjectiveSummary') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [SubjectiveSummary] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'VersionNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [VersionNo] nvarchar(250) NULL
 
@@ -1005,6 +978,9 @@ IF OBJECT_ID(N'dbo.TblDoctorEncounterFieldValue', N'U') IS NULL CREATE TABLE [db
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
     [EncounterID] bigint NULL DEFAULT 0,
     [FieldKey] nvarchar(250) NULL,
     [FormID] bigint NULL DEFAULT 0,
@@ -1021,6 +997,9 @@ IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'Del') IS NULL ALTER TABLE [
 IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterFieldValue] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterFieldValue] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterFieldValue] ADD [DeleteUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'EditDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterFieldValue] ADD [EditDate] date NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'EditTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterFieldValue] ADD [EditTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'EditUser') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterFieldValue] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'EncounterID') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterFieldValue] ADD [EncounterID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'FieldKey') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterFieldValue] ADD [FieldKey] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'FormID') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterFieldValue] ADD [FormID] bigint NULL DEFAULT 0
@@ -1065,6 +1044,7 @@ IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'UserNo') IS NULL ALTER 
 
 --[TblDocumentClassificationShareOrigin]
 IF OBJECT_ID(N'dbo.TblDocumentClassificationShareOrigin', N'U') IS NULL CREATE TABLE [dbo].[TblDocumentClassificationShareOrigin] (
+    [Id] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [CloudArmedUtc] datetime NULL,
     [OriginID] bigint NULL DEFAULT 0,
     [Secret] nvarchar(250) NULL)
@@ -1074,16 +1054,17 @@ IF COL_LENGTH(N'dbo.TblDocumentClassificationShareOrigin', N'Secret') IS NULL AL
 
 --[TblDocumentClassificationSnapshotState]
 IF OBJECT_ID(N'dbo.TblDocumentClassificationSnapshotState', N'U') IS NULL CREATE TABLE [dbo].[TblDocumentClassificationSnapshotState] (
+    [Id] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Generation] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblDocumentClassificationSnapshotState', N'Generation') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSnapshotState] ADD [Generation] nvarchar(250) NULL
 
 --[TblDocumentLink]
 IF OBJECT_ID(N'dbo.TblDocumentLink', N'U') IS NULL CREATE TABLE [dbo].[TblDocumentLink] (
+    [LinkID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
-    [LinkID] bigint NULL DEFAULT 0,
     [LinkKind] bigint NULL DEFAULT 0,
     [Origin] nvarchar(250) NULL,
     [Qty] decimal(18,3) NULL DEFAULT 0,
@@ -1100,7 +1081,6 @@ IF COL_LENGTH(N'dbo.TblDocumentLink', N'Del') IS NULL ALTER TABLE [dbo].[TblDocu
 IF COL_LENGTH(N'dbo.TblDocumentLink', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblDocumentLink] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblDocumentLink', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblDocumentLink] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblDocumentLink', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblDocumentLink] ADD [DeleteUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblDocumentLink', N'LinkID') IS NULL ALTER TABLE [dbo].[TblDocumentLink] ADD [LinkID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDocumentLink', N'LinkKind') IS NULL ALTER TABLE [dbo].[TblDocumentLink] ADD [LinkKind] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDocumentLink', N'Origin') IS NULL ALTER TABLE [dbo].[TblDocumentLink] ADD [Origin] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDocumentLink', N'Qty') IS NULL ALTER TABLE [dbo].[TblDocumentLink] ADD [Qty] decimal(18,3) NULL DEFAULT 0
@@ -1639,16 +1619,16 @@ IF COL_LENGTH(N'dbo.TblFatoraCostSource', N'SourceTreeID') IS NULL ALTER TABLE [
 
 --[TblFatoraExpense]
 IF OBJECT_ID(N'dbo.TblFatoraExpense', N'U') IS NULL CREATE TABLE [dbo].[TblFatoraExpense] (
+    [ExpenseID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Credit] decimal(18,3) NULL DEFAULT 0,
     [CurrCredit] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
-    [ExpenseID] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [Latin1_General_100_BIN2] nvarchar(250) NULL,
     [Note] nvarchar(max) NULL,
-    [RowVersion] nvarchar(250) NULL,
+    [RowVersion] rowversion NOT NULL,
     [SortOrder] int NULL DEFAULT 0,
     [SourceProductID] bigint NULL DEFAULT 0,
     [TemplateExpenseID] bigint NULL DEFAULT 0,
@@ -1658,11 +1638,10 @@ IF COL_LENGTH(N'dbo.TblFatoraExpense', N'CurrCredit') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblFatoraExpense', N'CurrID') IS NULL ALTER TABLE [dbo].[TblFatoraExpense] ADD [CurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraExpense', N'CurrSarf') IS NULL ALTER TABLE [dbo].[TblFatoraExpense] ADD [CurrSarf] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraExpense', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblFatoraExpense] ADD [DocumentType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatoraExpense', N'ExpenseID') IS NULL ALTER TABLE [dbo].[TblFatoraExpense] ADD [ExpenseID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraExpense', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblFatoraExpense] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraExpense', N'Latin1_General_100_BIN2') IS NULL ALTER TABLE [dbo].[TblFatoraExpense] ADD [Latin1_General_100_BIN2] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraExpense', N'Note') IS NULL ALTER TABLE [dbo].[TblFatoraExpense] ADD [Note] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblFatoraExpense', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblFatoraExpense] ADD [RowVersion] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatoraExpense', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblFatoraExpense] ADD [RowVersion] rowversion NOT NULL
 IF COL_LENGTH(N'dbo.TblFatoraExpense', N'SortOrder') IS NULL ALTER TABLE [dbo].[TblFatoraExpense] ADD [SortOrder] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraExpense', N'SourceProductID') IS NULL ALTER TABLE [dbo].[TblFatoraExpense] ADD [SourceProductID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraExpense', N'TemplateExpenseID') IS NULL ALTER TABLE [dbo].[TblFatoraExpense] ADD [TemplateExpenseID] bigint NULL DEFAULT 0
@@ -1731,7 +1710,6 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [ProjectID] bigint NULL DEFAULT 0,
     [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidID] bigint NULL DEFAULT 0,
-    [READCOMMITTED] nvarchar(250) NULL,
     [RecNote] nvarchar(max) NULL,
     [Sar] decimal(18,3) NULL DEFAULT 0,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -1739,6 +1717,7 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [SlahiaDate] date NULL,
     [StoreID] bigint NULL DEFAULT 0,
     [StoreName] nvarchar(max) NULL,
+    [Sum] decimal(18,3) NULL DEFAULT 0,
     [SumAlmadfo] nvarchar(250) NULL,
     [TreeCostID] bigint NULL DEFAULT 0,
     [UnitID] bigint NULL DEFAULT 0,
@@ -1807,7 +1786,6 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Printed') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ProjectID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ProjectID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ProjectItemID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ProjectItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'QaidID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [QaidID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'READCOMMITTED') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [READCOMMITTED] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'RecNote') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [RecNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Sar') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Sar] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -1815,6 +1793,7 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'SilaLineOrder') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'SlahiaDate') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [SlahiaDate] date NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'StoreID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [StoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'StoreName') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [StoreName] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Sum') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Sum] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'SumAlmadfo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [SumAlmadfo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'TreeCostID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [TreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'UnitID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [UnitID] bigint NULL DEFAULT 0
@@ -2063,7 +2042,6 @@ IF COL_LENGTH(N'dbo.TblGroupAndSheet', N'SheetID') IS NULL ALTER TABLE [dbo].[Tb
 
 --[TblHospitalTemplateMap]
 IF OBJECT_ID(N'dbo.TblHospitalTemplateMap', N'U') IS NULL CREATE TABLE [dbo].[TblHospitalTemplateMap] (
-    [TargetID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
@@ -2073,6 +2051,7 @@ IF OBJECT_ID(N'dbo.TblHospitalTemplateMap', N'U') IS NULL CREATE TABLE [dbo].[Tb
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [SourceKey] nvarchar(250) NULL,
+    [TargetID] bigint NULL DEFAULT 0,
     [TemplateKey] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblHospitalTemplateMap', N'Del') IS NULL ALTER TABLE [dbo].[TblHospitalTemplateMap] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblHospitalTemplateMap', N'EditDate') IS NULL ALTER TABLE [dbo].[TblHospitalTemplateMap] ADD [EditDate] date NULL
@@ -2083,6 +2062,7 @@ IF COL_LENGTH(N'dbo.TblHospitalTemplateMap', N'SaveDate') IS NULL ALTER TABLE [d
 IF COL_LENGTH(N'dbo.TblHospitalTemplateMap', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblHospitalTemplateMap] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblHospitalTemplateMap', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblHospitalTemplateMap] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblHospitalTemplateMap', N'SourceKey') IS NULL ALTER TABLE [dbo].[TblHospitalTemplateMap] ADD [SourceKey] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblHospitalTemplateMap', N'TargetID') IS NULL ALTER TABLE [dbo].[TblHospitalTemplateMap] ADD [TargetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblHospitalTemplateMap', N'TemplateKey') IS NULL ALTER TABLE [dbo].[TblHospitalTemplateMap] ADD [TemplateKey] nvarchar(250) NULL
 
 --[TblHospitalTemplateState]
@@ -2128,9 +2108,9 @@ IF COL_LENGTH(N'dbo.TblInfo', N'Titel') IS NULL ALTER TABLE [dbo].[TblInfo] ADD 
 
 --[TblInventoryEffectiveMovementLink]
 IF OBJECT_ID(N'dbo.TblInventoryEffectiveMovementLink', N'U') IS NULL CREATE TABLE [dbo].[TblInventoryEffectiveMovementLink] (
+    [EffectiveMovementLinkID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Accepted] nvarchar(250) NULL,
     [EffectiveDate] datetime NULL,
-    [EffectiveMovementLinkID] bigint NULL DEFAULT 0,
     [EventKind] bigint NULL DEFAULT 0,
     [NativeDocumentType] bigint NULL DEFAULT 0,
     [NativeFatoraID] bigint NULL DEFAULT 0,
@@ -2149,7 +2129,6 @@ IF OBJECT_ID(N'dbo.TblInventoryEffectiveMovementLink', N'U') IS NULL CREATE TABL
     [ValueDirection] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'Accepted') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [Accepted] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'EffectiveDate') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [EffectiveDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'EffectiveMovementLinkID') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [EffectiveMovementLinkID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'EventKind') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [EventKind] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'NativeDocumentType') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [NativeDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'NativeFatoraID') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [NativeFatoraID] bigint NULL DEFAULT 0
@@ -2166,6 +2145,27 @@ IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'SourceJardSessionLineI
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'SourceMovementID') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [SourceMovementID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'SourceRevision') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [SourceRevision] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'ValueDirection') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [ValueDirection] decimal(18,3) NULL DEFAULT 0
+
+--[TblInventoryRevaluationAudit]
+IF OBJECT_ID(N'dbo.TblInventoryRevaluationAudit', N'U') IS NULL CREATE TABLE [dbo].[TblInventoryRevaluationAudit] (
+    [MovementID] bigint NULL DEFAULT 0,
+    [NewCostTotal] decimal(18,3) NULL DEFAULT 0,
+    [NewUnitCost] decimal(18,3) NULL DEFAULT 0,
+    [OccurredAt] datetime NULL,
+    [OldCostTotal] decimal(18,3) NULL DEFAULT 0,
+    [OldUnitCost] decimal(18,3) NULL DEFAULT 0,
+    [TriggerDocumentType] bigint NULL DEFAULT 0,
+    [TriggerFatoraID] bigint NULL DEFAULT 0,
+    [UserID] bigint NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'MovementID') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [MovementID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'NewCostTotal') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [NewCostTotal] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'NewUnitCost') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [NewUnitCost] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'OccurredAt') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [OccurredAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'OldCostTotal') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [OldCostTotal] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'OldUnitCost') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [OldUnitCost] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'TriggerDocumentType') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [TriggerDocumentType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'TriggerFatoraID') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [TriggerFatoraID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'UserID') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [UserID] bigint NULL DEFAULT 0
 
 --[TblInvoiceAdmissionLink]
 IF OBJECT_ID(N'dbo.TblInvoiceAdmissionLink', N'U') IS NULL CREATE TABLE [dbo].[TblInvoiceAdmissionLink] (
@@ -2286,21 +2286,13 @@ IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [IsKashf] bit NULL DEFAULT 0,
     [IsMorajaa] bit NULL DEFAULT 0,
     [IsRoom] bit NULL DEFAULT 0,
-    [ItemAltasnef] nvarchar(250) NULL,
     [ItemAlwasf] nvarchar(max) NULL,
     [ItemBarcode] nvarchar(250) NULL,
     [ItemBarPrinter] nvarchar(250) NULL,
-    [ItemCategoryID] bigint NULL DEFAULT 0,
-    [ItemClassificationID] bigint NULL DEFAULT 0,
-    [ItemCode] nvarchar(50) NULL,
     [ItemCost] decimal(21,6) NULL DEFAULT 0,
     [ItemCurrID] bigint NULL DEFAULT 0,
-    [ItemFilterClassificationID] bigint NULL DEFAULT 0,
-    [ItemFilterGroupID] bigint NULL DEFAULT 0,
     [ItemForma] nvarchar(250) NULL,
     [ItemFullName] nvarchar(250) NULL,
-    [ItemGroup] nvarchar(250) NULL,
-    [ItemGroupID] bigint NULL DEFAULT 0,
     [ItemHasSerialNumber] nvarchar(250) NULL,
     [ItemHasSlahia] nvarchar(250) NULL,
     [ItemImage] varbinary(max) NULL,
@@ -2336,8 +2328,8 @@ IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [MontajColor5] nvarchar(250) NULL,
     [Name] nvarchar(250) NULL,
     [Number] bigint NULL DEFAULT 0,
-    [OPTIMIZE] nvarchar(250) NULL,
     [ParentName] nvarchar(250) NULL,
+    [RoomCareType] bigint NULL DEFAULT 0,
     [RoomCount] bigint NULL DEFAULT 0,
     [RoomFloor] nvarchar(250) NULL,
     [RoomNo] bigint NULL DEFAULT 0,
@@ -2348,7 +2340,6 @@ IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [Stock] nvarchar(250) NULL,
     [TreeID] bigint NULL DEFAULT 0,
     [UnitID] bigint NULL DEFAULT 0,
-    [UNKNOWN] nvarchar(250) NULL,
     [Value] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblItem', N'Attribute') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Attribute] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'Balance') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Balance] decimal(18,3) NULL DEFAULT 0
@@ -2381,21 +2372,13 @@ IF COL_LENGTH(N'dbo.TblItem', N'HideItem') IS NULL ALTER TABLE [dbo].[TblItem] A
 IF COL_LENGTH(N'dbo.TblItem', N'IsKashf') IS NULL ALTER TABLE [dbo].[TblItem] ADD [IsKashf] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'IsMorajaa') IS NULL ALTER TABLE [dbo].[TblItem] ADD [IsMorajaa] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'IsRoom') IS NULL ALTER TABLE [dbo].[TblItem] ADD [IsRoom] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblItem', N'ItemAltasnef') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemAltasnef] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemAlwasf') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemAlwasf] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemBarcode') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemBarcode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemBarPrinter') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemBarPrinter] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'ItemCategoryID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemCategoryID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblItem', N'ItemClassificationID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemClassificationID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblItem', N'ItemCode') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemCode] nvarchar(50) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemCost') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemCost] decimal(21,6) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemCurrID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemCurrID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblItem', N'ItemFilterClassificationID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemFilterClassificationID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblItem', N'ItemFilterGroupID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemFilterGroupID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemForma') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemForma] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemFullName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemFullName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'ItemGroup') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemGroup] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'ItemGroupID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemGroupID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemHasSerialNumber') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemHasSerialNumber] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemHasSlahia') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemHasSlahia] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemImage') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemImage] varbinary(max) NULL
@@ -2431,8 +2414,8 @@ IF COL_LENGTH(N'dbo.TblItem', N'MontajColor4') IS NULL ALTER TABLE [dbo].[TblIte
 IF COL_LENGTH(N'dbo.TblItem', N'MontajColor5') IS NULL ALTER TABLE [dbo].[TblItem] ADD [MontajColor5] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'Name') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'Number') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Number] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblItem', N'OPTIMIZE') IS NULL ALTER TABLE [dbo].[TblItem] ADD [OPTIMIZE] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ParentName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ParentName] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'RoomCareType') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomCareType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'RoomCount') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomCount] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'RoomFloor') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomFloor] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'RoomNo') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomNo] bigint NULL DEFAULT 0
@@ -2443,7 +2426,6 @@ IF COL_LENGTH(N'dbo.TblItem', N'SortOrder') IS NULL ALTER TABLE [dbo].[TblItem] 
 IF COL_LENGTH(N'dbo.TblItem', N'Stock') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Stock] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'TreeID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [TreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'UnitID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [UnitID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblItem', N'UNKNOWN') IS NULL ALTER TABLE [dbo].[TblItem] ADD [UNKNOWN] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'Value') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Value] decimal(18,3) NULL DEFAULT 0
 
 --[TblItemGift]
@@ -2711,6 +2693,7 @@ IF OBJECT_ID(N'dbo.TblLabDeviceMessage', N'U') IS NULL CREATE TABLE [dbo].[TblLa
     [ReceivedAt] datetime NULL,
     [RemoteIp] nvarchar(250) NULL,
     [SampleID] bigint NULL DEFAULT 0,
+    [Status] nvarchar(250) NULL,
     [TotalLength] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ErrorText') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [ErrorText] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'HostMachine') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [HostMachine] nvarchar(250) NULL
@@ -2725,6 +2708,7 @@ IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'RawText') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ReceivedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [ReceivedAt] datetime NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'RemoteIp') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [RemoteIp] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'SampleID') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [SampleID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'Status') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [Status] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'TotalLength') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [TotalLength] decimal(18,3) NULL DEFAULT 0
 
 --[TblLabDeviceResult]
@@ -2746,6 +2730,7 @@ IF OBJECT_ID(N'dbo.TblLabDeviceResult', N'U') IS NULL CREATE TABLE [dbo].[TblLab
     [ResolvedAt] datetime NULL,
     [ResolvedBy] nvarchar(250) NULL,
     [SpecimenID] bigint NULL DEFAULT 0,
+    [Status] nvarchar(250) NULL,
     [StatusReason] nvarchar(max) NULL,
     [TargetUnit] nvarchar(250) NULL,
     [TemplateFieldID] bigint NULL DEFAULT 0)
@@ -2765,6 +2750,7 @@ IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'ReferenceText') IS NULL ALTER TABLE [
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'ResolvedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [ResolvedAt] datetime NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'ResolvedBy') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [ResolvedBy] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'SpecimenID') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [SpecimenID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'Status') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [Status] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'StatusReason') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [StatusReason] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'TargetUnit') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [TargetUnit] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'TemplateFieldID') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [TemplateFieldID] bigint NULL DEFAULT 0
@@ -3070,6 +3056,7 @@ IF COL_LENGTH(N'dbo.TblLabResultApproval', N'SaveUser') IS NULL ALTER TABLE [dbo
 
 --[TblLabResultLineApproval]
 IF OBJECT_ID(N'dbo.TblLabResultLineApproval', N'U') IS NULL CREATE TABLE [dbo].[TblLabResultLineApproval] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ApprovedAt] datetime NULL,
     [ApprovedBy] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
@@ -3343,32 +3330,32 @@ IF COL_LENGTH(N'dbo.TblLabServiceReportGroup', N'SaveUser') IS NULL ALTER TABLE 
 
 --[TblLabServiceTemplateMap]
 IF OBJECT_ID(N'dbo.TblLabServiceTemplateMap', N'U') IS NULL CREATE TABLE [dbo].[TblLabServiceTemplateMap] (
-    [TemplateID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
-    [IDNumber] bigint NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
-    [SaveUser] bigint NULL DEFAULT 0)
+    [SaveUser] bigint NULL DEFAULT 0,
+    [TemplateID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblLabServiceTemplateMap', N'Del') IS NULL ALTER TABLE [dbo].[TblLabServiceTemplateMap] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabServiceTemplateMap', N'EditDate') IS NULL ALTER TABLE [dbo].[TblLabServiceTemplateMap] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabServiceTemplateMap', N'EditTime') IS NULL ALTER TABLE [dbo].[TblLabServiceTemplateMap] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblLabServiceTemplateMap', N'EditUser') IS NULL ALTER TABLE [dbo].[TblLabServiceTemplateMap] ADD [EditUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabServiceTemplateMap', N'IDNumber') IS NULL ALTER TABLE [dbo].[TblLabServiceTemplateMap] ADD [IDNumber] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabServiceTemplateMap', N'ItemID') IS NULL ALTER TABLE [dbo].[TblLabServiceTemplateMap] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabServiceTemplateMap', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabServiceTemplateMap] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabServiceTemplateMap', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblLabServiceTemplateMap] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblLabServiceTemplateMap', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblLabServiceTemplateMap] ADD [SaveUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabServiceTemplateMap', N'TemplateID') IS NULL ALTER TABLE [dbo].[TblLabServiceTemplateMap] ADD [TemplateID] bigint NULL DEFAULT 0
 
 --[TblLabSpecimen]
 IF OBJECT_ID(N'dbo.TblLabSpecimen', N'U') IS NULL CREATE TABLE [dbo].[TblLabSpecimen] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AccessionNo] bigint NULL DEFAULT 0,
     [AccessionText] nvarchar(max) NULL,
-    [CollectedAt] datetime NULL,
+    [CollectedAt] datetime2(7) NULL,
     [DailyDate] datetime NULL,
     [DailyNo] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
@@ -3391,7 +3378,7 @@ IF OBJECT_ID(N'dbo.TblLabSpecimen', N'U') IS NULL CREATE TABLE [dbo].[TblLabSpec
     [TubeTypeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'AccessionNo') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [AccessionNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'AccessionText') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [AccessionText] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblLabSpecimen', N'CollectedAt') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [CollectedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabSpecimen', N'CollectedAt') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [CollectedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'DailyDate') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [DailyDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'DailyNo') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [DailyNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'Del') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [Del] int NULL DEFAULT 0
@@ -3436,8 +3423,19 @@ IF COL_LENGTH(N'dbo.TblLabSpecimenDayNo', N'SaveDate') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblLabSpecimenDayNo', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblLabSpecimenDayNo] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblLabSpecimenDayNo', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblLabSpecimenDayNo] ADD [SaveUser] bigint NULL DEFAULT 0
 
+--[TblLabSpecimenNo]
+IF OBJECT_ID(N'dbo.TblLabSpecimenNo', N'U') IS NULL CREATE TABLE [dbo].[TblLabSpecimenNo] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblLabSpecimenNo', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabSpecimenNo] ADD [SaveDate] date NULL
+IF COL_LENGTH(N'dbo.TblLabSpecimenNo', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblLabSpecimenNo] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblLabSpecimenNo', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblLabSpecimenNo] ADD [SaveUser] bigint NULL DEFAULT 0
+
 --[TblLabSpecimenService]
 IF OBJECT_ID(N'dbo.TblLabSpecimenService', N'U') IS NULL CREATE TABLE [dbo].[TblLabSpecimenService] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
@@ -3557,9 +3555,9 @@ IF COL_LENGTH(N'dbo.TblManufacturingBatch', N'Version') IS NULL ALTER TABLE [dbo
 
 --[TblManufacturingBatchContribution]
 IF OBJECT_ID(N'dbo.TblManufacturingBatchContribution', N'U') IS NULL CREATE TABLE [dbo].[TblManufacturingBatchContribution] (
+    [ContributionID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ActualBaseQuantity] decimal(18,3) NULL DEFAULT 0,
     [ActualCost] decimal(18,3) NULL DEFAULT 0,
-    [ContributionID] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [OutputLineID] bigint NULL DEFAULT 0,
@@ -3569,7 +3567,6 @@ IF OBJECT_ID(N'dbo.TblManufacturingBatchContribution', N'U') IS NULL CREATE TABL
     [RecipeQuantity] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'ActualBaseQuantity') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [ActualBaseQuantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'ActualCost') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [ActualCost] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'ContributionID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [ContributionID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'OutputLineID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [OutputLineID] bigint NULL DEFAULT 0
@@ -3618,8 +3615,8 @@ IF COL_LENGTH(N'dbo.TblManufacturingBatchOutput', N'SortOrder') IS NULL ALTER TA
 
 --[TblManufacturingDemandLink]
 IF OBJECT_ID(N'dbo.TblManufacturingDemandLink', N'U') IS NULL CREATE TABLE [dbo].[TblManufacturingDemandLink] (
+    [DemandLinkID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
-    [DemandLinkID] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [IsCommitted] bit NULL DEFAULT 0,
@@ -3629,7 +3626,6 @@ IF OBJECT_ID(N'dbo.TblManufacturingDemandLink', N'U') IS NULL CREATE TABLE [dbo]
     [SourceFatoraID] bigint NULL DEFAULT 0,
     [SourceMovementID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblManufacturingDemandLink', N'Del') IS NULL ALTER TABLE [dbo].[TblManufacturingDemandLink] ADD [Del] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblManufacturingDemandLink', N'DemandLinkID') IS NULL ALTER TABLE [dbo].[TblManufacturingDemandLink] ADD [DemandLinkID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingDemandLink', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingDemandLink] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingDemandLink', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingDemandLink] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingDemandLink', N'IsCommitted') IS NULL ALTER TABLE [dbo].[TblManufacturingDemandLink] ADD [IsCommitted] bit NULL DEFAULT 0
@@ -3641,11 +3637,11 @@ IF COL_LENGTH(N'dbo.TblManufacturingDemandLink', N'SourceMovementID') IS NULL AL
 
 --[TblManufacturingDemandReturnMap]
 IF OBJECT_ID(N'dbo.TblManufacturingDemandReturnMap', N'U') IS NULL CREATE TABLE [dbo].[TblManufacturingDemandReturnMap] (
+    [ReturnMapID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [Quantity] decimal(18,3) NULL DEFAULT 0,
     [ReturnDocumentType] bigint NULL DEFAULT 0,
     [ReturnFatoraID] bigint NULL DEFAULT 0,
-    [ReturnMapID] bigint NULL DEFAULT 0,
     [ReturnMovementID] bigint NULL DEFAULT 0,
     [SourceDocumentType] bigint NULL DEFAULT 0,
     [SourceFatoraID] bigint NULL DEFAULT 0,
@@ -3654,11 +3650,27 @@ IF COL_LENGTH(N'dbo.TblManufacturingDemandReturnMap', N'Del') IS NULL ALTER TABL
 IF COL_LENGTH(N'dbo.TblManufacturingDemandReturnMap', N'Quantity') IS NULL ALTER TABLE [dbo].[TblManufacturingDemandReturnMap] ADD [Quantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingDemandReturnMap', N'ReturnDocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingDemandReturnMap] ADD [ReturnDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingDemandReturnMap', N'ReturnFatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingDemandReturnMap] ADD [ReturnFatoraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblManufacturingDemandReturnMap', N'ReturnMapID') IS NULL ALTER TABLE [dbo].[TblManufacturingDemandReturnMap] ADD [ReturnMapID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingDemandReturnMap', N'ReturnMovementID') IS NULL ALTER TABLE [dbo].[TblManufacturingDemandReturnMap] ADD [ReturnMovementID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingDemandReturnMap', N'SourceDocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingDemandReturnMap] ADD [SourceDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingDemandReturnMap', N'SourceFatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingDemandReturnMap] ADD [SourceFatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingDemandReturnMap', N'SourceMovementID') IS NULL ALTER TABLE [dbo].[TblManufacturingDemandReturnMap] ADD [SourceMovementID] bigint NULL DEFAULT 0
+
+--[TblManufacturingOperationAudit]
+IF OBJECT_ID(N'dbo.TblManufacturingOperationAudit', N'U') IS NULL CREATE TABLE [dbo].[TblManufacturingOperationAudit] (
+    [AfterSnapshot] nvarchar(250) NULL,
+    [BeforeSnapshot] nvarchar(250) NULL,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [OccurredAt] datetime NULL,
+    [Operation] nvarchar(16) NULL,
+    [UserID] bigint NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'AfterSnapshot') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [AfterSnapshot] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'BeforeSnapshot') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [BeforeSnapshot] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [DocumentType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [FatoraID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'OccurredAt') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [OccurredAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'Operation') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [Operation] nvarchar(16) NULL
+IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'UserID') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [UserID] bigint NULL DEFAULT 0
 
 --[TblManufacturingReviewOccurrence]
 IF OBJECT_ID(N'dbo.TblManufacturingReviewOccurrence', N'U') IS NULL CREATE TABLE [dbo].[TblManufacturingReviewOccurrence] (
@@ -3686,12 +3698,12 @@ IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'TargetUserNo') IS NULL 
 
 --[TblManufacturingSourceRevision]
 IF OBJECT_ID(N'dbo.TblManufacturingSourceRevision', N'U') IS NULL CREATE TABLE [dbo].[TblManufacturingSourceRevision] (
+    [RevisionID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ChildDocumentType] bigint NULL DEFAULT 0,
     [ChildFatoraID] bigint NULL DEFAULT 0,
     [LogicalOrderMovementID] bigint NULL DEFAULT 0,
     [ParentDocumentType] bigint NULL DEFAULT 0,
     [ParentFatoraID] bigint NULL DEFAULT 0,
-    [RevisionID] uniqueidentifier NULL,
     [RootDocumentType] bigint NULL DEFAULT 0,
     [RootFatoraID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ChildDocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ChildDocumentType] bigint NULL DEFAULT 0
@@ -3699,13 +3711,12 @@ IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ChildFatoraID') IS NULL A
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'LogicalOrderMovementID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [LogicalOrderMovementID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ParentDocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ParentDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ParentFatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ParentFatoraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'RevisionID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [RevisionID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'RootDocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [RootDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'RootFatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [RootFatoraID] bigint NULL DEFAULT 0
 
 --[TblMarbleAccrual]
 IF OBJECT_ID(N'dbo.TblMarbleAccrual', N'U') IS NULL CREATE TABLE [dbo].[TblMarbleAccrual] (
-    [AccrualID] bigint NULL DEFAULT 0,
+    [AccrualID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
@@ -3722,7 +3733,6 @@ IF OBJECT_ID(N'dbo.TblMarbleAccrual', N'U') IS NULL CREATE TABLE [dbo].[TblMarbl
     [SaveUser] bigint NULL DEFAULT 0,
     [TotalBase] decimal(18,3) NULL DEFAULT 0,
     [TotalCurrency] decimal(18,3) NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblMarbleAccrual', N'AccrualID') IS NULL ALTER TABLE [dbo].[TblMarbleAccrual] ADD [AccrualID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleAccrual', N'Del') IS NULL ALTER TABLE [dbo].[TblMarbleAccrual] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleAccrual', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblMarbleAccrual] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleAccrual', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMarbleAccrual] ADD [EditDate] date NULL
@@ -3992,7 +4002,6 @@ IF COL_LENGTH(N'dbo.TblMarbleService', N'ServiceItemID') IS NULL ALTER TABLE [db
 
 --[TblMarbleTechnicianRate]
 IF OBJECT_ID(N'dbo.TblMarbleTechnicianRate', N'U') IS NULL CREATE TABLE [dbo].[TblMarbleTechnicianRate] (
-    [TechnicianTreeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
@@ -4005,6 +4014,7 @@ IF OBJECT_ID(N'dbo.TblMarbleTechnicianRate', N'U') IS NULL CREATE TABLE [dbo].[T
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [ServiceItemID] bigint NULL DEFAULT 0,
+    [TechnicianTreeID] bigint NULL DEFAULT 0,
     [WageKind] bigint NULL DEFAULT 0,
     [WageRate] decimal(18,3) NULL DEFAULT 0,
     [WageUnit] nvarchar(250) NULL)
@@ -4020,6 +4030,7 @@ IF COL_LENGTH(N'dbo.TblMarbleTechnicianRate', N'SaveDate') IS NULL ALTER TABLE [
 IF COL_LENGTH(N'dbo.TblMarbleTechnicianRate', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblMarbleTechnicianRate] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMarbleTechnicianRate', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblMarbleTechnicianRate] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleTechnicianRate', N'ServiceItemID') IS NULL ALTER TABLE [dbo].[TblMarbleTechnicianRate] ADD [ServiceItemID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleTechnicianRate', N'TechnicianTreeID') IS NULL ALTER TABLE [dbo].[TblMarbleTechnicianRate] ADD [TechnicianTreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleTechnicianRate', N'WageKind') IS NULL ALTER TABLE [dbo].[TblMarbleTechnicianRate] ADD [WageKind] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleTechnicianRate', N'WageRate') IS NULL ALTER TABLE [dbo].[TblMarbleTechnicianRate] ADD [WageRate] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleTechnicianRate', N'WageUnit') IS NULL ALTER TABLE [dbo].[TblMarbleTechnicianRate] ADD [WageUnit] nvarchar(250) NULL
@@ -4070,6 +4081,26 @@ IF COL_LENGTH(N'dbo.TblMarbleWastePosting', N'SaveTime') IS NULL ALTER TABLE [db
 IF COL_LENGTH(N'dbo.TblMarbleWastePosting', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblMarbleWastePosting] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleWastePosting', N'TotalBase') IS NULL ALTER TABLE [dbo].[TblMarbleWastePosting] ADD [TotalBase] decimal(18,3) NULL DEFAULT 0
 
+--[TblMedicalMedicationEvent]
+IF OBJECT_ID(N'dbo.TblMedicalMedicationEvent', N'U') IS NULL CREATE TABLE [dbo].[TblMedicalMedicationEvent] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreatedAt] datetime2 NULL,
+    [CreatedBy] nvarchar(100) NULL,
+    [EventType] nvarchar(40) NULL,
+    [NewStatus] nvarchar(250) NULL,
+    [OldStatus] nvarchar(250) NULL,
+    [PrescriptionID] bigint NULL DEFAULT 0,
+    [Reason] varchar(40) NULL,
+    [ScheduleID] bigint NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblMedicalMedicationEvent', N'CreatedAt') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationEvent] ADD [CreatedAt] datetime2 NULL
+IF COL_LENGTH(N'dbo.TblMedicalMedicationEvent', N'CreatedBy') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationEvent] ADD [CreatedBy] nvarchar(100) NULL
+IF COL_LENGTH(N'dbo.TblMedicalMedicationEvent', N'EventType') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationEvent] ADD [EventType] nvarchar(40) NULL
+IF COL_LENGTH(N'dbo.TblMedicalMedicationEvent', N'NewStatus') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationEvent] ADD [NewStatus] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMedicalMedicationEvent', N'OldStatus') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationEvent] ADD [OldStatus] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMedicalMedicationEvent', N'PrescriptionID') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationEvent] ADD [PrescriptionID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMedicalMedicationEvent', N'Reason') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationEvent] ADD [Reason] varchar(40) NULL
+IF COL_LENGTH(N'dbo.TblMedicalMedicationEvent', N'ScheduleID') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationEvent] ADD [ScheduleID] bigint NULL DEFAULT 0
+
 --[TblMedicalMedicationSchedule]
 IF OBJECT_ID(N'dbo.TblMedicalMedicationSchedule', N'U') IS NULL CREATE TABLE [dbo].[TblMedicalMedicationSchedule] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -4087,7 +4118,7 @@ IF OBJECT_ID(N'dbo.TblMedicalMedicationSchedule', N'U') IS NULL CREATE TABLE [db
     [GivenTime] datetime NULL,
     [GivenUser] nvarchar(250) NULL,
     [ItemID] bigint NULL DEFAULT 0,
-    [LineKey] nvarchar(250) NULL,
+    [LineKey] uniqueidentifier NULL,
     [MedicationName] nvarchar(250) NULL,
     [Note] nvarchar(max) NULL,
     [PrescriptionID] bigint NULL DEFAULT 0,
@@ -4098,7 +4129,8 @@ IF OBJECT_ID(N'dbo.TblMedicalMedicationSchedule', N'U') IS NULL CREATE TABLE [db
     [ScheduledDate] datetime NULL,
     [ScheduledTime] datetime NULL,
     [SickNo] bigint NULL DEFAULT 0,
-    [SkipReason] nvarchar(250) NULL)
+    [SkipReason] nvarchar(250) NULL,
+    [Status] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblMedicalMedicationSchedule', N'Del') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationSchedule] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalMedicationSchedule', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationSchedule] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblMedicalMedicationSchedule', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationSchedule] ADD [DeleteTime] time(7) NULL
@@ -4113,7 +4145,7 @@ IF COL_LENGTH(N'dbo.TblMedicalMedicationSchedule', N'GivenDate') IS NULL ALTER T
 IF COL_LENGTH(N'dbo.TblMedicalMedicationSchedule', N'GivenTime') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationSchedule] ADD [GivenTime] datetime NULL
 IF COL_LENGTH(N'dbo.TblMedicalMedicationSchedule', N'GivenUser') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationSchedule] ADD [GivenUser] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMedicalMedicationSchedule', N'ItemID') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationSchedule] ADD [ItemID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMedicalMedicationSchedule', N'LineKey') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationSchedule] ADD [LineKey] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMedicalMedicationSchedule', N'LineKey') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationSchedule] ADD [LineKey] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblMedicalMedicationSchedule', N'MedicationName') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationSchedule] ADD [MedicationName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMedicalMedicationSchedule', N'Note') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationSchedule] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblMedicalMedicationSchedule', N'PrescriptionID') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationSchedule] ADD [PrescriptionID] bigint NULL DEFAULT 0
@@ -4125,30 +4157,38 @@ IF COL_LENGTH(N'dbo.TblMedicalMedicationSchedule', N'ScheduledDate') IS NULL ALT
 IF COL_LENGTH(N'dbo.TblMedicalMedicationSchedule', N'ScheduledTime') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationSchedule] ADD [ScheduledTime] datetime NULL
 IF COL_LENGTH(N'dbo.TblMedicalMedicationSchedule', N'SickNo') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationSchedule] ADD [SickNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalMedicationSchedule', N'SkipReason') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationSchedule] ADD [SkipReason] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMedicalMedicationSchedule', N'Status') IS NULL ALTER TABLE [dbo].[TblMedicalMedicationSchedule] ADD [Status] nvarchar(250) NULL
 
 --[TblMedicalNursingNote]
 IF OBJECT_ID(N'dbo.TblMedicalNursingNote', N'U') IS NULL CREATE TABLE [dbo].[TblMedicalNursingNote] (
+    [NoteID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [BloodPressure] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [EnterNo] bigint NULL DEFAULT 0,
     [NoteAt] datetime NULL,
-    [NoteID] uniqueidentifier NULL,
     [NoteText] nvarchar(max) NULL,
     [NurseUser] nvarchar(250) NULL,
     [Oxygen] nvarchar(250) NULL,
     [Pulse] nvarchar(250) NULL,
     [Respiration] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SickNo] bigint NULL DEFAULT 0,
     [Temperature] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'BloodPressure') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [BloodPressure] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'Del') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'EnterNo') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [EnterNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'NoteAt') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [NoteAt] datetime NULL
-IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'NoteID') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [NoteID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'NoteText') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [NoteText] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'NurseUser') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [NurseUser] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'Oxygen') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [Oxygen] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'Pulse') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [Pulse] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'Respiration') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [Respiration] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [SaveDate] date NULL
+IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [SaveUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'SickNo') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [SickNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'Temperature') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [Temperature] nvarchar(250) NULL
 
 --[TblMedicalPrescription]
@@ -4170,7 +4210,8 @@ IF OBJECT_ID(N'dbo.TblMedicalPrescription', N'U') IS NULL CREATE TABLE [dbo].[Tb
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
-    [SickNo] bigint NULL DEFAULT 0)
+    [SickNo] bigint NULL DEFAULT 0,
+    [Status] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblMedicalPrescription', N'ChartGeneratedAt') IS NULL ALTER TABLE [dbo].[TblMedicalPrescription] ADD [ChartGeneratedAt] datetime NULL
 IF COL_LENGTH(N'dbo.TblMedicalPrescription', N'ChartVersion') IS NULL ALTER TABLE [dbo].[TblMedicalPrescription] ADD [ChartVersion] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMedicalPrescription', N'Del') IS NULL ALTER TABLE [dbo].[TblMedicalPrescription] ADD [Del] int NULL DEFAULT 0
@@ -4188,25 +4229,25 @@ IF COL_LENGTH(N'dbo.TblMedicalPrescription', N'SaveDate') IS NULL ALTER TABLE [d
 IF COL_LENGTH(N'dbo.TblMedicalPrescription', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblMedicalPrescription] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMedicalPrescription', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblMedicalPrescription] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalPrescription', N'SickNo') IS NULL ALTER TABLE [dbo].[TblMedicalPrescription] ADD [SickNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMedicalPrescription', N'Status') IS NULL ALTER TABLE [dbo].[TblMedicalPrescription] ADD [Status] nvarchar(250) NULL
 
 --[TblMedicalPrescriptionDispense]
 IF OBJECT_ID(N'dbo.TblMedicalPrescriptionDispense', N'U') IS NULL CREATE TABLE [dbo].[TblMedicalPrescriptionDispense] (
+    [DispenseID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
-    [DispenseID] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [PrescriptionID] bigint NULL DEFAULT 0,
-    [PresLineKey] nvarchar(250) NULL,
+    [PresLineKey] uniqueidentifier NULL,
     [Qty] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblMedicalPrescriptionDispense', N'Del') IS NULL ALTER TABLE [dbo].[TblMedicalPrescriptionDispense] ADD [Del] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMedicalPrescriptionDispense', N'DispenseID') IS NULL ALTER TABLE [dbo].[TblMedicalPrescriptionDispense] ADD [DispenseID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalPrescriptionDispense', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblMedicalPrescriptionDispense] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalPrescriptionDispense', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblMedicalPrescriptionDispense] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalPrescriptionDispense', N'PrescriptionID') IS NULL ALTER TABLE [dbo].[TblMedicalPrescriptionDispense] ADD [PrescriptionID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMedicalPrescriptionDispense', N'PresLineKey') IS NULL ALTER TABLE [dbo].[TblMedicalPrescriptionDispense] ADD [PresLineKey] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMedicalPrescriptionDispense', N'PresLineKey') IS NULL ALTER TABLE [dbo].[TblMedicalPrescriptionDispense] ADD [PresLineKey] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblMedicalPrescriptionDispense', N'Qty') IS NULL ALTER TABLE [dbo].[TblMedicalPrescriptionDispense] ADD [Qty] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalPrescriptionDispense', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblMedicalPrescriptionDispense] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblMedicalPrescriptionDispense', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblMedicalPrescriptionDispense] ADD [SaveTime] time(7) NULL
@@ -4256,9 +4297,10 @@ IF OBJECT_ID(N'dbo.TblMedicalServiceExecution', N'U') IS NULL CREATE TABLE [dbo]
     [MedicalServiceID] uniqueidentifier NULL,
     [Quantity] decimal(18,3) NULL DEFAULT 0,
     [RequestedDate] datetime NULL,
-    [RowVersion] nvarchar(250) NULL,
+    [RowVersion] rowversion NOT NULL,
     [SickNo] bigint NULL DEFAULT 0,
     [SourceEncounterID] bigint NULL DEFAULT 0,
+    [Status] nvarchar(250) NULL,
     [UpdatedAt] datetime2(7) NULL,
     [UpdatedBy] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblMedicalServiceExecution', N'CreatedAt') IS NULL ALTER TABLE [dbo].[TblMedicalServiceExecution] ADD [CreatedAt] datetime2 NULL
@@ -4276,15 +4318,16 @@ IF COL_LENGTH(N'dbo.TblMedicalServiceExecution', N'LabResult') IS NULL ALTER TAB
 IF COL_LENGTH(N'dbo.TblMedicalServiceExecution', N'MedicalServiceID') IS NULL ALTER TABLE [dbo].[TblMedicalServiceExecution] ADD [MedicalServiceID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblMedicalServiceExecution', N'Quantity') IS NULL ALTER TABLE [dbo].[TblMedicalServiceExecution] ADD [Quantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalServiceExecution', N'RequestedDate') IS NULL ALTER TABLE [dbo].[TblMedicalServiceExecution] ADD [RequestedDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblMedicalServiceExecution', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblMedicalServiceExecution] ADD [RowVersion] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMedicalServiceExecution', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblMedicalServiceExecution] ADD [RowVersion] rowversion NOT NULL
 IF COL_LENGTH(N'dbo.TblMedicalServiceExecution', N'SickNo') IS NULL ALTER TABLE [dbo].[TblMedicalServiceExecution] ADD [SickNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalServiceExecution', N'SourceEncounterID') IS NULL ALTER TABLE [dbo].[TblMedicalServiceExecution] ADD [SourceEncounterID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMedicalServiceExecution', N'Status') IS NULL ALTER TABLE [dbo].[TblMedicalServiceExecution] ADD [Status] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMedicalServiceExecution', N'UpdatedAt') IS NULL ALTER TABLE [dbo].[TblMedicalServiceExecution] ADD [UpdatedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblMedicalServiceExecution', N'UpdatedBy') IS NULL ALTER TABLE [dbo].[TblMedicalServiceExecution] ADD [UpdatedBy] nvarchar(250) NULL
 
 --[TblMedicalServiceInvoiceState]
 IF OBJECT_ID(N'dbo.TblMedicalServiceInvoiceState', N'U') IS NULL CREATE TABLE [dbo].[TblMedicalServiceInvoiceState] (
-    [AttemptID] bigint NULL DEFAULT 0,
+    [AttemptID] uniqueidentifier NULL,
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [IsPublishing] bit NULL DEFAULT 0,
@@ -4292,7 +4335,7 @@ IF OBJECT_ID(N'dbo.TblMedicalServiceInvoiceState', N'U') IS NULL CREATE TABLE [d
     [SnapshotXml] nvarchar(max) NULL,
     [UpdatedAt] datetime2(7) NULL,
     [UpdatedBy] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblMedicalServiceInvoiceState', N'AttemptID') IS NULL ALTER TABLE [dbo].[TblMedicalServiceInvoiceState] ADD [AttemptID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMedicalServiceInvoiceState', N'AttemptID') IS NULL ALTER TABLE [dbo].[TblMedicalServiceInvoiceState] ADD [AttemptID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblMedicalServiceInvoiceState', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblMedicalServiceInvoiceState] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalServiceInvoiceState', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblMedicalServiceInvoiceState] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalServiceInvoiceState', N'IsPublishing') IS NULL ALTER TABLE [dbo].[TblMedicalServiceInvoiceState] ADD [IsPublishing] bit NULL DEFAULT 0
@@ -4397,6 +4440,7 @@ IF OBJECT_ID(N'dbo.TblOperationSchedule', N'U') IS NULL CREATE TABLE [dbo].[TblO
     [SaveUser] bigint NULL DEFAULT 0,
     [ScheduleDate] datetime NULL,
     [SickNo] bigint NULL DEFAULT 0,
+    [Status] nvarchar(250) NULL,
     [SurgeonDocNo] bigint NULL DEFAULT 0,
     [TeamText] nvarchar(max) NULL,
     [TimeFrom] nvarchar(250) NULL,
@@ -4418,6 +4462,7 @@ IF COL_LENGTH(N'dbo.TblOperationSchedule', N'SaveTime') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblOperationSchedule', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblOperationSchedule] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblOperationSchedule', N'ScheduleDate') IS NULL ALTER TABLE [dbo].[TblOperationSchedule] ADD [ScheduleDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblOperationSchedule', N'SickNo') IS NULL ALTER TABLE [dbo].[TblOperationSchedule] ADD [SickNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblOperationSchedule', N'Status') IS NULL ALTER TABLE [dbo].[TblOperationSchedule] ADD [Status] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblOperationSchedule', N'SurgeonDocNo') IS NULL ALTER TABLE [dbo].[TblOperationSchedule] ADD [SurgeonDocNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblOperationSchedule', N'TeamText') IS NULL ALTER TABLE [dbo].[TblOperationSchedule] ADD [TeamText] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblOperationSchedule', N'TimeFrom') IS NULL ALTER TABLE [dbo].[TblOperationSchedule] ADD [TimeFrom] nvarchar(250) NULL
@@ -4501,6 +4546,7 @@ IF COL_LENGTH(N'dbo.TblPartyContact', N'WhatsApp') IS NULL ALTER TABLE [dbo].[Tb
 
 --[TblPartyLink]
 IF OBJECT_ID(N'dbo.TblPartyLink', N'U') IS NULL CREATE TABLE [dbo].[TblPartyLink] (
+    [LinkID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ControlTreeID] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
@@ -4510,7 +4556,6 @@ IF OBJECT_ID(N'dbo.TblPartyLink', N'U') IS NULL CREATE TABLE [dbo].[TblPartyLink
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [IsCurrent] bit NULL DEFAULT 0,
-    [LinkID] bigint NULL DEFAULT 0,
     [PartyID] bigint NULL DEFAULT 0,
     [PartyType] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
@@ -4526,7 +4571,6 @@ IF COL_LENGTH(N'dbo.TblPartyLink', N'EditDate') IS NULL ALTER TABLE [dbo].[TblPa
 IF COL_LENGTH(N'dbo.TblPartyLink', N'EditTime') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblPartyLink', N'EditUser') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPartyLink', N'IsCurrent') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [IsCurrent] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblPartyLink', N'LinkID') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [LinkID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPartyLink', N'PartyID') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [PartyID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPartyLink', N'PartyType') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [PartyType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPartyLink', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [SaveDate] date NULL
@@ -4646,7 +4690,8 @@ IF OBJECT_ID(N'dbo.TblPatientProblemList', N'U') IS NULL CREATE TABLE [dbo].[Tbl
     [OnsetDate] datetime NULL,
     [ProblemName] nvarchar(250) NULL,
     [Severity] varchar(20) NULL,
-    [SickNo] bigint NULL DEFAULT 0)
+    [SickNo] bigint NULL DEFAULT 0,
+    [Status] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'CurrentTreatment') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [CurrentTreatment] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'Del') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'LastReviewDate') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [LastReviewDate] datetime NULL
@@ -4655,6 +4700,7 @@ IF COL_LENGTH(N'dbo.TblPatientProblemList', N'OnsetDate') IS NULL ALTER TABLE [d
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'ProblemName') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [ProblemName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'Severity') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [Severity] varchar(20) NULL
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'SickNo') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [SickNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPatientProblemList', N'Status') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [Status] nvarchar(250) NULL
 
 --[TblPresDose]
 IF OBJECT_ID(N'dbo.TblPresDose', N'U') IS NULL CREATE TABLE [dbo].[TblPresDose] (
@@ -4666,9 +4712,11 @@ IF OBJECT_ID(N'dbo.TblPresDuration', N'U') IS NULL CREATE TABLE [dbo].[TblPresDu
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [Duration] nvarchar(250) NULL,
+    [DurationCode] nvarchar(250) NULL,
     [DurationDays] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblPresDuration', N'Del') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresDuration', N'Duration') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [Duration] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblPresDuration', N'DurationCode') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [DurationCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPresDuration', N'DurationDays') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [DurationDays] bigint NULL DEFAULT 0
 
 --[TblPresFrquency]
@@ -4678,6 +4726,7 @@ IF OBJECT_ID(N'dbo.TblPresFrquency', N'U') IS NULL CREATE TABLE [dbo].[TblPresFr
     [Del] int NULL DEFAULT 0,
     [FrequencyCode] nvarchar(250) NULL,
     [Frquency] nvarchar(250) NULL,
+    [IntervalHours] bigint NULL DEFAULT 0,
     [IsAsNeeded] bit NULL DEFAULT 0,
     [IsStat] bit NULL DEFAULT 0,
     [TimesPerDay] bigint NULL DEFAULT 0)
@@ -4685,6 +4734,7 @@ IF COL_LENGTH(N'dbo.TblPresFrquency', N'DefaultTimes') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblPresFrquency', N'Del') IS NULL ALTER TABLE [dbo].[TblPresFrquency] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresFrquency', N'FrequencyCode') IS NULL ALTER TABLE [dbo].[TblPresFrquency] ADD [FrequencyCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPresFrquency', N'Frquency') IS NULL ALTER TABLE [dbo].[TblPresFrquency] ADD [Frquency] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblPresFrquency', N'IntervalHours') IS NULL ALTER TABLE [dbo].[TblPresFrquency] ADD [IntervalHours] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresFrquency', N'IsAsNeeded') IS NULL ALTER TABLE [dbo].[TblPresFrquency] ADD [IsAsNeeded] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresFrquency', N'IsStat') IS NULL ALTER TABLE [dbo].[TblPresFrquency] ADD [IsStat] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresFrquency', N'TimesPerDay') IS NULL ALTER TABLE [dbo].[TblPresFrquency] ADD [TimesPerDay] bigint NULL DEFAULT 0
@@ -4706,15 +4756,13 @@ IF COL_LENGTH(N'dbo.TblPresRoute', N'Route') IS NULL ALTER TABLE [dbo].[TblPresR
 --[TblPresVisit]
 IF OBJECT_ID(N'dbo.TblPresVisit', N'U') IS NULL CREATE TABLE [dbo].[TblPresVisit] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [BASE64] nvarchar(250) NULL,
-    [BINARY] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
+    [DocNote] nvarchar(max) NULL,
     [Dose] nvarchar(250) NULL,
     [Duration] nvarchar(250) NULL,
-    [ELEMENTS] nvarchar(250) NULL,
     [FatoraID] bigint NULL DEFAULT 0,
     [Frquency] nvarchar(250) NULL,
     [MedicationId] bigint NULL DEFAULT 0,
@@ -4723,22 +4771,19 @@ IF OBJECT_ID(N'dbo.TblPresVisit', N'U') IS NULL CREATE TABLE [dbo].[TblPresVisit
     [PresDurationDays] bigint NULL DEFAULT 0,
     [PresFrequencyCode] nvarchar(250) NULL,
     [PresItemID] bigint NULL DEFAULT 0,
-    [PresLineKey] nvarchar(250) NULL,
+    [PresLineKey] uniqueidentifier NULL,
     [PresQuantity] decimal(18,3) NULL DEFAULT 0,
     [PresStartDate] datetime NULL,
     [PresStartTime] datetime NULL,
     [PresTimesPerDay] bigint NULL DEFAULT 0,
-    [Route] nvarchar(250) NULL,
-    [XSINIL] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblPresVisit', N'BASE64') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [BASE64] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblPresVisit', N'BINARY') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [BINARY] nvarchar(250) NULL
+    [Route] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblPresVisit', N'Del') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresVisit', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblPresVisit', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblPresVisit', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [DeleteUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPresVisit', N'DocNote') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [DocNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblPresVisit', N'Dose') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [Dose] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPresVisit', N'Duration') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [Duration] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblPresVisit', N'ELEMENTS') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [ELEMENTS] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPresVisit', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresVisit', N'Frquency') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [Frquency] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPresVisit', N'MedicationId') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [MedicationId] bigint NULL DEFAULT 0
@@ -4747,13 +4792,12 @@ IF COL_LENGTH(N'dbo.TblPresVisit', N'PrescriptionID') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PresDurationDays') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresDurationDays] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PresFrequencyCode') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresFrequencyCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PresItemID') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresItemID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblPresVisit', N'PresLineKey') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresLineKey] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblPresVisit', N'PresLineKey') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresLineKey] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PresQuantity') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresQuantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PresStartDate') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresStartDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PresStartTime') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresStartTime] datetime NULL
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PresTimesPerDay') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresTimesPerDay] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresVisit', N'Route') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [Route] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblPresVisit', N'XSINIL') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [XSINIL] nvarchar(250) NULL
 
 --[TblPrice]
 IF OBJECT_ID(N'dbo.TblPrice', N'U') IS NULL CREATE TABLE [dbo].[TblPrice] (
@@ -4834,19 +4878,35 @@ IF COL_LENGTH(N'dbo.TblPriceExamNo', N'SaveUser') IS NULL ALTER TABLE [dbo].[Tbl
 IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSetting] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AdminNote] nvarchar(max) NULL,
+    [AllowGift] bit NULL DEFAULT 0,
     [AllowLocalUpdate] bit NULL DEFAULT 0,
     [AllowQaidMaly] bit NULL DEFAULT 0,
     [AllowSlahiaDate] bit NULL DEFAULT 0,
     [AllowStore] bit NULL DEFAULT 0,
+    [AllowTaqreep] bit NULL DEFAULT 0,
     [AllowUnit] bit NULL DEFAULT 0,
+    [AlowRepeateItem] bit NULL DEFAULT 0,
     [ArchivePrepareMode] bigint NULL DEFAULT 0,
-    [AsasAltahmel] nvarchar(250) NULL,
-    [AutoUpdateCheck] bit NULL DEFAULT 0,
+    [AsasAltahmel] decimal(18,3) NULL DEFAULT 0,
+    [AskCurrencyRate] bit NULL DEFAULT 0,
+    [AutoFatoraTempShra] bit NULL DEFAULT 0,
+    [AutoUpdateCheck] bit NULL,
     [BackupIntervalHours] bigint NULL DEFAULT 0,
     [BackupPath] nvarchar(250) NULL,
+    [BarcodeReaderImagePath] nvarchar(250) NULL,
+    [BioDatabaseName] nvarchar(250) NULL,
+    [BioPassword] nvarchar(250) NULL,
+    [BioServerName] nvarchar(250) NULL,
+    [BioTimeServerType] int NULL DEFAULT 0,
+    [BioTimeUrl] nvarchar(250) NULL,
+    [BioTimeVersion] nvarchar(250) NULL,
+    [BioUserName] nvarchar(250) NULL,
     [CardMasrofNisba] decimal(18,3) NULL DEFAULT 0,
+    [CasherPrinter] nvarchar(250) NULL,
     [ChFatoraBarcode] bit NULL DEFAULT 0,
-    [CodeLabelSize] nvarchar(250) NULL,
+    [ChFatoraLiveEnter] bit NULL DEFAULT 0,
+    [ChSmartItemSearch] bit NULL DEFAULT 0,
+    [CodeLabelSize] int NULL DEFAULT 0,
     [CodePrinter] nvarchar(250) NULL,
     [CompanyMessage] nvarchar(max) NULL,
     [CostAsSarShra] decimal(18,3) NULL DEFAULT 0,
@@ -4857,44 +4917,60 @@ IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSet
     [DecimalsPrice] decimal(18,3) NULL DEFAULT 0,
     [DecimalsQuantity] decimal(18,3) NULL DEFAULT 0,
     [DecimalsRate] decimal(18,3) NULL DEFAULT 0,
+    [defult_curr] nvarchar(250) NULL,
+    [DefultUnity] int NULL DEFAULT 0,
     [DeskSlimmingEnabled] bit NULL DEFAULT 0,
     [DesktopOfflineMaxDays] bigint NULL DEFAULT 0,
     [DesktopOfflineMirrorPath] nvarchar(250) NULL,
     [DesktopOfflineOnLoss] nvarchar(250) NULL,
-    [DocumentClassificationEnabled] bit NULL DEFAULT 0,
+    [DocumentClassificationEnabled] bit NULL,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [ElkhsmMenHesabarhanBahz] bit NULL DEFAULT 0,
     [EndSession] bigint NULL DEFAULT 0,
-    [EnterFatoraGarmetra] nvarchar(250) NULL,
+    [EntajCostQema] decimal(18,3) NULL DEFAULT 0,
+    [EnterFatoraGarmetra] int NULL DEFAULT 0,
     [EnterProject] nvarchar(250) NULL,
-    [EnterTreeCost] decimal(18,3) NULL DEFAULT 0,
-    [GroupTalabyaPrinter] nvarchar(250) NULL,
+    [EnterTreeCost] int NULL DEFAULT 0,
+    [EventTime] decimal(18,3) NULL DEFAULT 0,
+    [GroupTalabyaPrinter] bit NULL,
+    [HideFatoraDetails] bit NULL DEFAULT 0,
+    [HideFatoraQR] bit NULL DEFAULT 0,
     [HideTreeMelsavel] bit NULL DEFAULT 0,
+    [HomeAssistantURL] nvarchar(250) NULL,
     [HospitalAdmissionFileFeeItemID] bigint NULL DEFAULT 0,
+    [HospitalAutoRoomInvoice] bit NULL DEFAULT 0,
+    [HospitalMedicationOverdueMinutes] bigint NULL DEFAULT 0,
+    [HospitalPharmacySheetID] bigint NULL DEFAULT 0,
+    [HospitalStructuredPrescription] bit NULL DEFAULT 0,
+    [KeyDr] nvarchar(250) NULL,
     [LabExternalBilling] nvarchar(250) NULL,
     [LabExternalPostJournal] nvarchar(250) NULL,
     [LabExternalPriceSource] decimal(18,3) NULL DEFAULT 0,
     [LabLabelPrinter] nvarchar(250) NULL,
     [LabLabelsAtReception] nvarchar(250) NULL,
     [LegacyOrderLinkUi] nvarchar(250) NULL,
-    [ManufacturingEffectiveCorrection] nvarchar(250) NULL,
+    [ManufacturingEffectiveCorrection] bit NULL,
     [MarbleCatalogVersion] nvarchar(250) NULL,
     [MarbleExpenseTreeID] bigint NULL DEFAULT 0,
     [MarbleJournalSheetID] bigint NULL DEFAULT 0,
     [MarbleSchemaReady] bit NULL DEFAULT 0,
+    [MezanCode] int NULL DEFAULT 0,
+    [NewAfterSave] bit NULL DEFAULT 0,
     [OrderApprovalLimit] decimal(18,3) NULL DEFAULT 0,
-    [OrderAutoPermit] nvarchar(250) NULL,
+    [OrderAutoPermit] bit NULL,
     [OrderIssueInvoiceSheet] nvarchar(250) NULL,
     [OrderProductionCreditTree] decimal(18,3) NULL DEFAULT 0,
     [OrderProductionSheet] nvarchar(250) NULL,
     [OrderProductionValuation] nvarchar(250) NULL,
     [OrderReceiptInvoiceSheet] nvarchar(250) NULL,
-    [PaperType] bigint NULL DEFAULT 0,
-    [PrintAfterSave] nvarchar(250) NULL,
+    [PaperType] int NULL DEFAULT 0,
+    [PrintAfterSave] int NULL DEFAULT 0,
+    [PrintFatoraDirect] bit NULL DEFAULT 0,
     [ProgGroupNo] bigint NULL DEFAULT 0,
     [ProgLogOut] bigint NULL DEFAULT 0,
-    [ProjectBudgetAlertMode] bigint NULL DEFAULT 0,
+    [ProjectBudgetAlertMode] int NULL,
     [PurchaseVarianceTolerance] decimal(18,3) NULL DEFAULT 0,
     [ReligiousCityCode] nvarchar(32) NULL,
     [ReligiousDailyContentNotifications] bit NULL DEFAULT 0,
@@ -4903,51 +4979,89 @@ IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSet
     [ReligiousPanelEnabled] bit NULL DEFAULT 0,
     [ReligiousPrayerNotifications] bit NULL DEFAULT 0,
     [SarSarf] decimal(18,3) NULL DEFAULT 0,
-    [SendDiagnosticsToSila] nvarchar(250) NULL,
+    [SearchWithOutEnter] bit NULL DEFAULT 0,
+    [SendDiagnosticsToSila] bit NULL DEFAULT 0,
+    [SendDiagnosticsToVelrato] bit NULL,
     [ServiceJobsEnabled] bit NULL DEFAULT 0,
     [ServiceJobWaitSeconds] bigint NULL DEFAULT 0,
+    [SetMandobSarNisbaPay] bit NULL DEFAULT 0,
+    [SetNisbaTreeByFatora] bit NULL DEFAULT 0,
+    [ShowAlbaad] int NULL DEFAULT 0,
+    [ShowMaxUnityKmia] bit NULL DEFAULT 0,
+    [ShowSadadForm] bit NULL DEFAULT 0,
+    [ShowTreeAsTreeCost] bit NULL DEFAULT 0,
+    [ShowUserShortCutButton] bit NULL DEFAULT 0,
     [SilaClassicShell] nvarchar(250) NULL,
     [SkipCheackItemMelsavel] bit NULL DEFAULT 0,
     [SkipSetItemOrHesabMelsavel] bigint NULL DEFAULT 0,
+    [SMSApiKey] nvarchar(250) NULL,
+    [SMSCallerID] nvarchar(250) NULL,
     [SMSLastMelsavelMessage] nvarchar(max) NULL,
+    [SMSSecretKey] nvarchar(250) NULL,
     [StopAutoBackup] bit NULL DEFAULT 0,
     [StopAutoClose] bit NULL DEFAULT 0,
+    [StopAutoSelectUnity] bit NULL DEFAULT 0,
     [SubLedgerPickMode] bigint NULL DEFAULT 0,
-    [SystemEdit_Marble] nvarchar(250) NULL,
-    [SystemEdit_PelteZa] nvarchar(250) NULL,
-    [SystemEdit_Resturant] nvarchar(250) NULL,
-    [SystemEdit_Welvezo] nvarchar(250) NULL,
-    [SystemType] bigint NULL DEFAULT 0,
-    [TreeJardType] bigint NULL DEFAULT 0,
-    [TreeType] bigint NULL DEFAULT 0,
+    [SystemEdit_Car] int NULL DEFAULT 0,
+    [SystemEdit_Gartefen] int NULL DEFAULT 0,
+    [SystemEdit_Marble] int NULL DEFAULT 0,
+    [SystemEdit_PelteZa] int NULL DEFAULT 0,
+    [SystemEdit_Resturant] int NULL DEFAULT 0,
+    [SystemEdit_Service] int NULL DEFAULT 0,
+    [SystemEdit_Welvezo] int NULL DEFAULT 0,
+    [SystemType] int NULL,
+    [TOKEN] nvarchar(250) NULL,
+    [TreeJardType] int NULL DEFAULT 0,
+    [TreeType] int NULL DEFAULT 0,
     [UseBranches] bit NULL DEFAULT 0,
     [UseCloudMailbox] bit NULL DEFAULT 0,
-    [UseCostCenters] bit NULL DEFAULT 0,
+    [UseCostCenters] bit NULL,
     [UseDesktopOffline] bit NULL DEFAULT 0,
-    [UseItemExpiryDates] bit NULL DEFAULT 0,
+    [UseItemExpiryDates] bit NULL,
+    [UseNewMainShell] bit NULL DEFAULT 0,
     [UseOrderWorkflow] bit NULL DEFAULT 0,
     [UseOrderWorkOrder] bit NULL DEFAULT 0,
     [UseProjects] bit NULL DEFAULT 0,
     [UseSilaWorkspace] bit NULL DEFAULT 0,
     [UseSubLedger] bit NULL DEFAULT 0,
+    [UseVelratoWorkspace] bit NULL DEFAULT 0,
     [VelratoAiDocumentMode] bigint NULL DEFAULT 0,
+    [VelratoClassicShell] bit NULL DEFAULT 0,
     [VerNumber] nvarchar(250) NULL,
+    [WahadatAsasAltahmel] int NULL DEFAULT 0,
     [WhatsAppLastMelsavelMessage] nvarchar(max) NULL,
+    [WorkHouer] decimal(18,3) NULL DEFAULT 0,
     [YearStartDate] datetime NULL)
 IF COL_LENGTH(N'dbo.TblProgSetting', N'AdminNote') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [AdminNote] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'AllowGift') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [AllowGift] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'AllowLocalUpdate') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [AllowLocalUpdate] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'AllowQaidMaly') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [AllowQaidMaly] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'AllowSlahiaDate') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [AllowSlahiaDate] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'AllowStore') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [AllowStore] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'AllowTaqreep') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [AllowTaqreep] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'AllowUnit') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [AllowUnit] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'AlowRepeateItem') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [AlowRepeateItem] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ArchivePrepareMode') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ArchivePrepareMode] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'AsasAltahmel') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [AsasAltahmel] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'AutoUpdateCheck') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [AutoUpdateCheck] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'AsasAltahmel') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [AsasAltahmel] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'AskCurrencyRate') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [AskCurrencyRate] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'AutoFatoraTempShra') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [AutoFatoraTempShra] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'AutoUpdateCheck') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [AutoUpdateCheck] bit NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'BackupIntervalHours') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [BackupIntervalHours] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'BackupPath') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [BackupPath] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'BarcodeReaderImagePath') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [BarcodeReaderImagePath] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'BioDatabaseName') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [BioDatabaseName] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'BioPassword') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [BioPassword] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'BioServerName') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [BioServerName] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'BioTimeServerType') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [BioTimeServerType] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'BioTimeUrl') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [BioTimeUrl] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'BioTimeVersion') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [BioTimeVersion] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'BioUserName') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [BioUserName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'CardMasrofNisba') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [CardMasrofNisba] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'CasherPrinter') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [CasherPrinter] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ChFatoraBarcode') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ChFatoraBarcode] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'CodeLabelSize') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [CodeLabelSize] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'ChFatoraLiveEnter') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ChFatoraLiveEnter] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'ChSmartItemSearch') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ChSmartItemSearch] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'CodeLabelSize') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [CodeLabelSize] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'CodePrinter') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [CodePrinter] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'CompanyMessage') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [CompanyMessage] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'CostAsSarShra') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [CostAsSarShra] decimal(18,3) NULL DEFAULT 0
@@ -4958,44 +5072,60 @@ IF COL_LENGTH(N'dbo.TblProgSetting', N'DecimalsPercent') IS NULL ALTER TABLE [db
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DecimalsPrice') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DecimalsPrice] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DecimalsQuantity') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DecimalsQuantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DecimalsRate') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DecimalsRate] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'defult_curr') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [defult_curr] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'DefultUnity') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DefultUnity] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DeskSlimmingEnabled') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DeskSlimmingEnabled] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DesktopOfflineMaxDays') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DesktopOfflineMaxDays] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DesktopOfflineMirrorPath') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DesktopOfflineMirrorPath] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DesktopOfflineOnLoss') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DesktopOfflineOnLoss] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'DocumentClassificationEnabled') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DocumentClassificationEnabled] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'DocumentClassificationEnabled') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DocumentClassificationEnabled] bit NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'EditDate') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'EditTime') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'EditUser') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'ElkhsmMenHesabarhanBahz') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ElkhsmMenHesabarhanBahz] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'EndSession') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EndSession] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'EnterFatoraGarmetra') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EnterFatoraGarmetra] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'EntajCostQema') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EntajCostQema] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'EnterFatoraGarmetra') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EnterFatoraGarmetra] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'EnterProject') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EnterProject] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'EnterTreeCost') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EnterTreeCost] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'GroupTalabyaPrinter') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [GroupTalabyaPrinter] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'EnterTreeCost') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EnterTreeCost] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'EventTime') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EventTime] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'GroupTalabyaPrinter') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [GroupTalabyaPrinter] bit NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'HideFatoraDetails') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [HideFatoraDetails] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'HideFatoraQR') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [HideFatoraQR] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'HideTreeMelsavel') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [HideTreeMelsavel] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'HomeAssistantURL') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [HomeAssistantURL] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'HospitalAdmissionFileFeeItemID') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [HospitalAdmissionFileFeeItemID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'HospitalAutoRoomInvoice') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [HospitalAutoRoomInvoice] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'HospitalMedicationOverdueMinutes') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [HospitalMedicationOverdueMinutes] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'HospitalPharmacySheetID') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [HospitalPharmacySheetID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'HospitalStructuredPrescription') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [HospitalStructuredPrescription] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'KeyDr') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [KeyDr] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'LabExternalBilling') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabExternalBilling] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'LabExternalPostJournal') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabExternalPostJournal] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'LabExternalPriceSource') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabExternalPriceSource] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'LabLabelPrinter') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabLabelPrinter] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'LabLabelsAtReception') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabLabelsAtReception] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'LegacyOrderLinkUi') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LegacyOrderLinkUi] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'ManufacturingEffectiveCorrection') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ManufacturingEffectiveCorrection] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'ManufacturingEffectiveCorrection') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ManufacturingEffectiveCorrection] bit NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'MarbleCatalogVersion') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [MarbleCatalogVersion] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'MarbleExpenseTreeID') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [MarbleExpenseTreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'MarbleJournalSheetID') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [MarbleJournalSheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'MarbleSchemaReady') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [MarbleSchemaReady] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'MezanCode') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [MezanCode] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'NewAfterSave') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [NewAfterSave] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderApprovalLimit') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderApprovalLimit] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderAutoPermit') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderAutoPermit] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderAutoPermit') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderAutoPermit] bit NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderIssueInvoiceSheet') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderIssueInvoiceSheet] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderProductionCreditTree') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderProductionCreditTree] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderProductionSheet') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderProductionSheet] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderProductionValuation') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderProductionValuation] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderReceiptInvoiceSheet') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderReceiptInvoiceSheet] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'PaperType') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [PaperType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'PrintAfterSave') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [PrintAfterSave] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'PaperType') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [PaperType] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'PrintAfterSave') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [PrintAfterSave] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'PrintFatoraDirect') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [PrintFatoraDirect] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ProgGroupNo') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ProgGroupNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ProgLogOut') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ProgLogOut] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'ProjectBudgetAlertMode') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ProjectBudgetAlertMode] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'ProjectBudgetAlertMode') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ProjectBudgetAlertMode] int NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'PurchaseVarianceTolerance') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [PurchaseVarianceTolerance] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ReligiousCityCode') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ReligiousCityCode] nvarchar(32) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ReligiousDailyContentNotifications') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ReligiousDailyContentNotifications] bit NULL DEFAULT 0
@@ -5004,36 +5134,58 @@ IF COL_LENGTH(N'dbo.TblProgSetting', N'ReligiousOccasionNotifications') IS NULL 
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ReligiousPanelEnabled') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ReligiousPanelEnabled] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ReligiousPrayerNotifications') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ReligiousPrayerNotifications] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SarSarf') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SarSarf] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'SendDiagnosticsToSila') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SendDiagnosticsToSila] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'SearchWithOutEnter') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SearchWithOutEnter] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'SendDiagnosticsToSila') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SendDiagnosticsToSila] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'SendDiagnosticsToVelrato') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SendDiagnosticsToVelrato] bit NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ServiceJobsEnabled') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ServiceJobsEnabled] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ServiceJobWaitSeconds') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ServiceJobWaitSeconds] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'SetMandobSarNisbaPay') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SetMandobSarNisbaPay] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'SetNisbaTreeByFatora') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SetNisbaTreeByFatora] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'ShowAlbaad') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ShowAlbaad] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'ShowMaxUnityKmia') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ShowMaxUnityKmia] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'ShowSadadForm') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ShowSadadForm] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'ShowTreeAsTreeCost') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ShowTreeAsTreeCost] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'ShowUserShortCutButton') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ShowUserShortCutButton] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SilaClassicShell') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SilaClassicShell] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SkipCheackItemMelsavel') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SkipCheackItemMelsavel] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SkipSetItemOrHesabMelsavel') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SkipSetItemOrHesabMelsavel] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'SMSApiKey') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SMSApiKey] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'SMSCallerID') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SMSCallerID] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SMSLastMelsavelMessage') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SMSLastMelsavelMessage] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'SMSSecretKey') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SMSSecretKey] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'StopAutoBackup') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [StopAutoBackup] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'StopAutoClose') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [StopAutoClose] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'StopAutoSelectUnity') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [StopAutoSelectUnity] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SubLedgerPickMode') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SubLedgerPickMode] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'SystemEdit_Marble') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SystemEdit_Marble] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'SystemEdit_PelteZa') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SystemEdit_PelteZa] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'SystemEdit_Resturant') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SystemEdit_Resturant] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'SystemEdit_Welvezo') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SystemEdit_Welvezo] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'SystemType') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SystemType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'TreeJardType') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [TreeJardType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'TreeType') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [TreeType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'SystemEdit_Car') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SystemEdit_Car] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'SystemEdit_Gartefen') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SystemEdit_Gartefen] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'SystemEdit_Marble') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SystemEdit_Marble] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'SystemEdit_PelteZa') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SystemEdit_PelteZa] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'SystemEdit_Resturant') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SystemEdit_Resturant] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'SystemEdit_Service') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SystemEdit_Service] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'SystemEdit_Welvezo') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SystemEdit_Welvezo] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'SystemType') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SystemType] int NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'TOKEN') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [TOKEN] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'TreeJardType') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [TreeJardType] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'TreeType') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [TreeType] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'UseBranches') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [UseBranches] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'UseCloudMailbox') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [UseCloudMailbox] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'UseCostCenters') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [UseCostCenters] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'UseCostCenters') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [UseCostCenters] bit NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'UseDesktopOffline') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [UseDesktopOffline] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'UseItemExpiryDates') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [UseItemExpiryDates] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'UseItemExpiryDates') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [UseItemExpiryDates] bit NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'UseNewMainShell') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [UseNewMainShell] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'UseOrderWorkflow') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [UseOrderWorkflow] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'UseOrderWorkOrder') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [UseOrderWorkOrder] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'UseProjects') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [UseProjects] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'UseSilaWorkspace') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [UseSilaWorkspace] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'UseSubLedger') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [UseSubLedger] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'UseVelratoWorkspace') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [UseVelratoWorkspace] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'VelratoAiDocumentMode') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [VelratoAiDocumentMode] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'VelratoClassicShell') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [VelratoClassicShell] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'VerNumber') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [VerNumber] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'WahadatAsasAltahmel') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [WahadatAsasAltahmel] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'WhatsAppLastMelsavelMessage') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [WhatsAppLastMelsavelMessage] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'WorkHouer') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [WorkHouer] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'YearStartDate') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [YearStartDate] datetime NULL
 
 --[TblProject]
@@ -5140,6 +5292,7 @@ IF COL_LENGTH(N'dbo.TblProjectItem', N'SortOrder') IS NULL ALTER TABLE [dbo].[Tb
 
 --[TblPurchaseVariance]
 IF OBJECT_ID(N'dbo.TblPurchaseVariance', N'U') IS NULL CREATE TABLE [dbo].[TblPurchaseVariance] (
+    [VarianceID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AcceptedAt] datetime NULL,
     [AcceptedBy] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
@@ -5165,7 +5318,6 @@ IF OBJECT_ID(N'dbo.TblPurchaseVariance', N'U') IS NULL CREATE TABLE [dbo].[TblPu
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [TolerancePercent] decimal(18,3) NULL DEFAULT 0,
-    [VarianceID] bigint NULL DEFAULT 0,
     [VarianceKind] bigint NULL DEFAULT 0,
     [WithinTolerance] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'AcceptedAt') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [AcceptedAt] datetime NULL
@@ -5193,7 +5345,6 @@ IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'SaveDate') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'TolerancePercent') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [TolerancePercent] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'VarianceID') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [VarianceID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'VarianceKind') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [VarianceKind] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'WithinTolerance') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [WithinTolerance] decimal(18,3) NULL DEFAULT 0
 
@@ -5421,6 +5572,7 @@ IF OBJECT_ID(N'dbo.TblRfqQuote', N'U') IS NULL CREATE TABLE [dbo].[TblRfqQuote] 
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
+    [ID] bigint NULL DEFAULT 0,
     [LeadDays] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [PaymentTerms] nvarchar(250) NULL,
@@ -5437,6 +5589,7 @@ IF COL_LENGTH(N'dbo.TblRfqQuote', N'Del') IS NULL ALTER TABLE [dbo].[TblRfqQuote
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [DeleteUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblRfqQuote', N'ID') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [ID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'LeadDays') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [LeadDays] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'Note') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'PaymentTerms') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [PaymentTerms] nvarchar(250) NULL
@@ -5617,6 +5770,7 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [FatoraSarType] bigint NULL DEFAULT 0,
     [FatoraStoreID] bigint NULL DEFAULT 0,
     [FatoraTreeCostID] bigint NULL DEFAULT 0,
+    [ID] bigint NULL DEFAULT 0,
     [IsMainBranch] bit NULL DEFAULT 0,
     [KhazenaID] bigint NULL DEFAULT 0,
     [KmiaPay] nvarchar(250) NULL,
@@ -5697,6 +5851,7 @@ IF COL_LENGTH(N'dbo.TblSheet', N'FatoraEntajStoreID') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraSarType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraSarType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraStoreID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraStoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraTreeCostID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraTreeCostID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'ID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'IsMainBranch') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [IsMainBranch] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'KhazenaID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [KhazenaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'KmiaPay') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [KmiaPay] nvarchar(250) NULL
@@ -5951,9 +6106,9 @@ IF COL_LENGTH(N'dbo.TblStoreItem', N'StoreMelsavel') IS NULL ALTER TABLE [dbo].[
 
 --[TblStoreOrderNotice]
 IF OBJECT_ID(N'dbo.TblStoreOrderNotice', N'U') IS NULL CREATE TABLE [dbo].[TblStoreOrderNotice] (
+    [NoticeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ConnectorID] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
-    [NoticeID] bigint NULL DEFAULT 0,
     [OrderID] bigint NULL DEFAULT 0,
     [ReceivedAtUtc] datetime NULL,
     [RequestID] uniqueidentifier NULL,
@@ -5962,7 +6117,6 @@ IF OBJECT_ID(N'dbo.TblStoreOrderNotice', N'U') IS NULL CREATE TABLE [dbo].[TblSt
     [SaveUser] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'ConnectorID') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [ConnectorID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'Del') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [Del] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'NoticeID') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [NoticeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'OrderID') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [OrderID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'ReceivedAtUtc') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [ReceivedAtUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'RequestID') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [RequestID] uniqueidentifier NULL
@@ -6172,6 +6326,7 @@ IF OBJECT_ID(N'dbo.TblTelegramBotUser', N'U') IS NULL CREATE TABLE [dbo].[TblTel
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
+    [Status] nvarchar(250) NULL,
     [TelegramUserId] bigint NULL DEFAULT 0,
     [UserNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'ApprovedByUser') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [ApprovedByUser] nvarchar(250) NULL
@@ -6186,6 +6341,7 @@ IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'LastLoginAt') IS NULL ALTER TABLE [db
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [SaveUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'Status') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [Status] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'TelegramUserId') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [TelegramUserId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'UserNo') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [UserNo] bigint NULL DEFAULT 0
 
@@ -6206,6 +6362,7 @@ IF OBJECT_ID(N'dbo.TblTelegramConversation', N'U') IS NULL CREATE TABLE [dbo].[T
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [StartedAt] datetime NULL,
+    [Status] nvarchar(250) NULL,
     [SummaryUpToMessageID] bigint NULL DEFAULT 0,
     [TelegramUserId] bigint NULL DEFAULT 0,
     [TurnCount] bigint NULL DEFAULT 0,
@@ -6224,6 +6381,7 @@ IF COL_LENGTH(N'dbo.TblTelegramConversation', N'SaveDate') IS NULL ALTER TABLE [
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'StartedAt') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [StartedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblTelegramConversation', N'Status') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [Status] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'SummaryUpToMessageID') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [SummaryUpToMessageID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'TelegramUserId') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [TelegramUserId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'TurnCount') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [TurnCount] bigint NULL DEFAULT 0
@@ -6516,13 +6674,11 @@ IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeType') IS NULL ALTER TABLE [dbo].[TblTre
 IF OBJECT_ID(N'dbo.TblTreeMelsavel', N'U') IS NULL CREATE TABLE [dbo].[TblTreeMelsavel] (
     [AvgCurrSarf] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
-    [REPEATABLEREAD] nvarchar(250) NULL,
     [TreeCostID] bigint NULL DEFAULT 0,
     [TreeCurrMelsavel] nvarchar(250) NULL,
     [TreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblTreeMelsavel', N'AvgCurrSarf') IS NULL ALTER TABLE [dbo].[TblTreeMelsavel] ADD [AvgCurrSarf] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeMelsavel', N'CurrID') IS NULL ALTER TABLE [dbo].[TblTreeMelsavel] ADD [CurrID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTreeMelsavel', N'REPEATABLEREAD') IS NULL ALTER TABLE [dbo].[TblTreeMelsavel] ADD [REPEATABLEREAD] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeMelsavel', N'TreeCostID') IS NULL ALTER TABLE [dbo].[TblTreeMelsavel] ADD [TreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeMelsavel', N'TreeCurrMelsavel') IS NULL ALTER TABLE [dbo].[TblTreeMelsavel] ADD [TreeCurrMelsavel] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeMelsavel', N'TreeID') IS NULL ALTER TABLE [dbo].[TblTreeMelsavel] ADD [TreeID] bigint NULL DEFAULT 0
@@ -6530,14 +6686,6 @@ IF COL_LENGTH(N'dbo.TblTreeMelsavel', N'TreeID') IS NULL ALTER TABLE [dbo].[TblT
 --[TblTreeStatic]
 IF OBJECT_ID(N'dbo.TblTreeStatic', N'U') IS NULL CREATE TABLE [dbo].[TblTreeStatic] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AjezFaied] nvarchar(250) NULL,
-    [CardMasrof] nvarchar(250) NULL,
-    [EradCard] nvarchar(250) NULL,
-    [EradKhazena] nvarchar(250) NULL,
-    [Khasara] nvarchar(250) NULL,
-    [Loss] nvarchar(250) NULL,
-    [Profit] nvarchar(250) NULL,
-    [Rebah] nvarchar(250) NULL,
     [TreeID_AjezFaied] bigint NULL DEFAULT 0,
     [TreeID_AjezFaiedStore] bigint NULL DEFAULT 0,
     [TreeID_AlamalCost] bigint NULL DEFAULT 0,
@@ -6559,8 +6707,12 @@ IF OBJECT_ID(N'dbo.TblTreeStatic', N'U') IS NULL CREATE TABLE [dbo].[TblTreeStat
     [TreeID_Employee] bigint NULL DEFAULT 0,
     [TreeID_EradCard] bigint NULL DEFAULT 0,
     [TreeID_EradKhazena] bigint NULL DEFAULT 0,
+    [TreeID_HospitalCompany] bigint NULL DEFAULT 0,
+    [TreeID_HospitalDoctor] bigint NULL DEFAULT 0,
     [TreeID_HospitalDoctorNisba] bigint NULL DEFAULT 0,
     [TreeID_HospitalEiada] bigint NULL DEFAULT 0,
+    [TreeID_HospitalOutsideEiada] bigint NULL DEFAULT 0,
+    [TreeID_HospitalVisa] bigint NULL DEFAULT 0,
     [TreeID_Khazena] bigint NULL DEFAULT 0,
     [TreeID_Makhzon] bigint NULL DEFAULT 0,
     [TreeID_MakhzonFirst] bigint NULL DEFAULT 0,
@@ -6578,14 +6730,6 @@ IF OBJECT_ID(N'dbo.TblTreeStatic', N'U') IS NULL CREATE TABLE [dbo].[TblTreeStat
     [TreeID_TahtAltashgelCost] bigint NULL DEFAULT 0,
     [TreeID_TotalPay] bigint NULL DEFAULT 0,
     [TreeID_TotalShra] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblTreeStatic', N'AjezFaied') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [AjezFaied] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTreeStatic', N'CardMasrof') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [CardMasrof] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTreeStatic', N'EradCard') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [EradCard] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTreeStatic', N'EradKhazena') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [EradKhazena] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTreeStatic', N'Khasara') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [Khasara] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTreeStatic', N'Loss') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [Loss] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTreeStatic', N'Profit') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [Profit] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTreeStatic', N'Rebah') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [Rebah] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeStatic', N'TreeID_AjezFaied') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [TreeID_AjezFaied] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeStatic', N'TreeID_AjezFaiedStore') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [TreeID_AjezFaiedStore] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeStatic', N'TreeID_AlamalCost') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [TreeID_AlamalCost] bigint NULL DEFAULT 0
@@ -6607,8 +6751,12 @@ IF COL_LENGTH(N'dbo.TblTreeStatic', N'TreeID_Customer') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblTreeStatic', N'TreeID_Employee') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [TreeID_Employee] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeStatic', N'TreeID_EradCard') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [TreeID_EradCard] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeStatic', N'TreeID_EradKhazena') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [TreeID_EradKhazena] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTreeStatic', N'TreeID_HospitalCompany') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [TreeID_HospitalCompany] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTreeStatic', N'TreeID_HospitalDoctor') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [TreeID_HospitalDoctor] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeStatic', N'TreeID_HospitalDoctorNisba') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [TreeID_HospitalDoctorNisba] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeStatic', N'TreeID_HospitalEiada') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [TreeID_HospitalEiada] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTreeStatic', N'TreeID_HospitalOutsideEiada') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [TreeID_HospitalOutsideEiada] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTreeStatic', N'TreeID_HospitalVisa') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [TreeID_HospitalVisa] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeStatic', N'TreeID_Khazena') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [TreeID_Khazena] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeStatic', N'TreeID_Makhzon') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [TreeID_Makhzon] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeStatic', N'TreeID_MakhzonFirst') IS NULL ALTER TABLE [dbo].[TblTreeStatic] ADD [TreeID_MakhzonFirst] bigint NULL DEFAULT 0
@@ -6629,6 +6777,7 @@ IF COL_LENGTH(N'dbo.TblTreeStatic', N'TreeID_TotalShra') IS NULL ALTER TABLE [db
 
 --[TblUnity]
 IF OBJECT_ID(N'dbo.TblUnity', N'U') IS NULL CREATE TABLE [dbo].[TblUnity] (
+    [UnitID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Aladad] nvarchar(250) NULL,
     [DocumentDateTaslem] nvarchar(250) NULL,
     [DocumentNo] nvarchar(200) NULL,
@@ -6642,7 +6791,6 @@ IF OBJECT_ID(N'dbo.TblUnity', N'U') IS NULL CREATE TABLE [dbo].[TblUnity] (
     [QaidID] bigint NULL DEFAULT 0,
     [UnitCount] bigint NULL DEFAULT 0,
     [UnitDefult] bigint NULL DEFAULT 0,
-    [UnitID] bigint NULL DEFAULT 0,
     [UnitKmia] decimal(18,3) NULL DEFAULT 0,
     [UnitName] nvarchar(max) NULL,
     [UnitSar] decimal(18,3) NULL DEFAULT 0)
@@ -6659,7 +6807,6 @@ IF COL_LENGTH(N'dbo.TblUnity', N'Price') IS NULL ALTER TABLE [dbo].[TblUnity] AD
 IF COL_LENGTH(N'dbo.TblUnity', N'QaidID') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [QaidID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'UnitCount') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitCount] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'UnitDefult') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitDefult] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblUnity', N'UnitID') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'UnitKmia') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitKmia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'UnitName') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitName] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblUnity', N'UnitSar') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitSar] decimal(18,3) NULL DEFAULT 0
@@ -6667,13 +6814,16 @@ IF COL_LENGTH(N'dbo.TblUnity', N'UnitSar') IS NULL ALTER TABLE [dbo].[TblUnity] 
 --[TblUser]
 IF OBJECT_ID(N'dbo.TblUser', N'U') IS NULL CREATE TABLE [dbo].[TblUser] (
     [UserNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AlkhasmNisba] nvarchar(250) NULL,
+    [AlkhasmType] int NULL DEFAULT 0,
     [Allowed] bit NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CardKhazenaID] bigint NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
-    [EndSession] bigint NULL DEFAULT 0,
+    [EndSession] int NULL DEFAULT 0,
     [GroupNo] bigint NULL DEFAULT 0,
     [HomeBranchID] bigint NULL DEFAULT 0,
+    [IsDoctor] bit NULL DEFAULT 0,
     [IsShiftEmployee] int NULL DEFAULT 0,
     [KhazenaID] bigint NULL DEFAULT 0,
     [MaxDiscountPercent] decimal(18,3) NULL DEFAULT 0,
@@ -6689,13 +6839,16 @@ IF OBJECT_ID(N'dbo.TblUser', N'U') IS NULL CREATE TABLE [dbo].[TblUser] (
     [UserPassword] nvarchar(250) NULL,
     [UserSarType] bigint NULL DEFAULT 0,
     [UserSingPath] nvarchar(250) NULL)
+IF COL_LENGTH(N'dbo.TblUser', N'AlkhasmNisba') IS NULL ALTER TABLE [dbo].[TblUser] ADD [AlkhasmNisba] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblUser', N'AlkhasmType') IS NULL ALTER TABLE [dbo].[TblUser] ADD [AlkhasmType] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'Allowed') IS NULL ALTER TABLE [dbo].[TblUser] ADD [Allowed] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'BranchID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'CardKhazenaID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [CardKhazenaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'DocNo') IS NULL ALTER TABLE [dbo].[TblUser] ADD [DocNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblUser', N'EndSession') IS NULL ALTER TABLE [dbo].[TblUser] ADD [EndSession] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblUser', N'EndSession') IS NULL ALTER TABLE [dbo].[TblUser] ADD [EndSession] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'GroupNo') IS NULL ALTER TABLE [dbo].[TblUser] ADD [GroupNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'HomeBranchID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [HomeBranchID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblUser', N'IsDoctor') IS NULL ALTER TABLE [dbo].[TblUser] ADD [IsDoctor] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'IsShiftEmployee') IS NULL ALTER TABLE [dbo].[TblUser] ADD [IsShiftEmployee] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'KhazenaID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [KhazenaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'MaxDiscountPercent') IS NULL ALTER TABLE [dbo].[TblUser] ADD [MaxDiscountPercent] decimal(18,3) NULL DEFAULT 0
@@ -6723,6 +6876,7 @@ IF OBJECT_ID(N'dbo.TblUserActiveSession', N'U') IS NULL CREATE TABLE [dbo].[TblU
     [SaveTime] time(0) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [SessionID] bigint NULL DEFAULT 0,
+    [Source] nvarchar(250) NULL,
     [StartedUtc] datetime NULL,
     [UserNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblUserActiveSession', N'ComputerName') IS NULL ALTER TABLE [dbo].[TblUserActiveSession] ADD [ComputerName] nvarchar(250) NULL
@@ -6734,6 +6888,7 @@ IF COL_LENGTH(N'dbo.TblUserActiveSession', N'SaveDate') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblUserActiveSession', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblUserActiveSession] ADD [SaveTime] time(0) NULL
 IF COL_LENGTH(N'dbo.TblUserActiveSession', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblUserActiveSession] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUserActiveSession', N'SessionID') IS NULL ALTER TABLE [dbo].[TblUserActiveSession] ADD [SessionID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblUserActiveSession', N'Source') IS NULL ALTER TABLE [dbo].[TblUserActiveSession] ADD [Source] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblUserActiveSession', N'StartedUtc') IS NULL ALTER TABLE [dbo].[TblUserActiveSession] ADD [StartedUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblUserActiveSession', N'UserNo') IS NULL ALTER TABLE [dbo].[TblUserActiveSession] ADD [UserNo] bigint NULL DEFAULT 0
 
@@ -6853,6 +7008,7 @@ IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'State') IS NULL ALTER TABLE [dbo]
 
 --[TblVelratoBranchSeedState]
 IF OBJECT_ID(N'dbo.TblVelratoBranchSeedState', N'U') IS NULL CREATE TABLE [dbo].[TblVelratoBranchSeedState] (
+    [Id] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [LoginName] nvarchar(250) NULL,
     [RegistryDatabase] nvarchar(128) NULL,
     [RollbackBackupPath] nvarchar(250) NULL,
@@ -7018,6 +7174,7 @@ IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'NextRunUtc') IS NULL ALTER TABL
 
 --[TblVelratoServiceJobWorker]
 IF OBJECT_ID(N'dbo.TblVelratoServiceJobWorker', N'U') IS NULL CREATE TABLE [dbo].[TblVelratoServiceJobWorker] (
+    [Id] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
@@ -7126,10 +7283,10 @@ IF OBJECT_ID(N'dbo.TblWhatsAppBatch', N'U') IS NULL CREATE TABLE [dbo].[TblWhats
     [PauseMaxSeconds] bigint NULL DEFAULT 0,
     [PauseMinSeconds] bigint NULL DEFAULT 0,
     [PauseRequested] bigint NULL DEFAULT 0,
-    [READCOMMITTED] nvarchar(250) NULL,
     [RetryDefiniteFailures] nvarchar(250) NULL,
-    [RowVersion] nvarchar(250) NULL,
+    [RowVersion] rowversion NOT NULL,
     [StartedUtc] datetime NULL,
+    [Status] nvarchar(250) NULL,
     [ValidateNumbers] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'BatchId') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [BatchId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CancellationRequested') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CancellationRequested] bigint NULL DEFAULT 0
@@ -7143,43 +7300,44 @@ IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseEveryCount') IS NULL ALTER TABLE [
 IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseMaxSeconds') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [PauseMaxSeconds] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseMinSeconds') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [PauseMinSeconds] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseRequested') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [PauseRequested] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'READCOMMITTED') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [READCOMMITTED] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'RetryDefiniteFailures') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [RetryDefiniteFailures] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [RowVersion] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [RowVersion] rowversion NOT NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'StartedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [StartedUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'Status') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [Status] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'ValidateNumbers') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [ValidateNumbers] nvarchar(250) NULL
 
 --[TblWhatsAppConsent]
 IF OBJECT_ID(N'dbo.TblWhatsAppConsent', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppConsent] (
+    [ConsentId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AccountId] bigint NULL DEFAULT 0,
-    [ConsentId] bigint NULL DEFAULT 0,
     [ConsentStatus] nvarchar(250) NULL,
     [CreatedAtUtc] datetime NULL,
     [CreatedByUser] nvarchar(250) NULL,
     [Evidence] nvarchar(250) NULL,
     [EvidenceAtUtc] datetime NULL,
     [RecipientE164] nvarchar(250) NULL,
-    [RowVersion] nvarchar(250) NULL,
+    [RowVersion] rowversion NOT NULL,
+    [Source] nvarchar(250) NULL,
     [UpdatedAtUtc] datetime NULL,
     [UpdatedByUser] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'AccountId') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [AccountId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'ConsentId') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [ConsentId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'ConsentStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [ConsentStatus] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'CreatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [CreatedAtUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'CreatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [CreatedByUser] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'Evidence') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [Evidence] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'EvidenceAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [EvidenceAtUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'RecipientE164') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [RecipientE164] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [RowVersion] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [RowVersion] rowversion NOT NULL
+IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'Source') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [Source] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'UpdatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [UpdatedAtUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'UpdatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [UpdatedByUser] nvarchar(250) NULL
 
 --[TblWhatsAppDeviceConfig]
 IF OBJECT_ID(N'dbo.TblWhatsAppDeviceConfig', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppDeviceConfig] (
+    [DeviceConfigId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ConnectedNumber] bigint NULL DEFAULT 0,
     [CreatedAtUtc] datetime NULL,
     [CreatedByUser] nvarchar(250) NULL,
-    [DeviceConfigId] bigint NULL DEFAULT 0,
     [DeviceFingerprint] nvarchar(250) NULL,
     [DeviceMode] bigint NULL DEFAULT 0,
     [DispatcherFingerprint] nvarchar(250) NULL,
@@ -7187,7 +7345,7 @@ IF OBJECT_ID(N'dbo.TblWhatsAppDeviceConfig', N'U') IS NULL CREATE TABLE [dbo].[T
     [OriginalFingerprint] nvarchar(250) NULL,
     [PendingLocalCleanupSessionId] bigint NULL DEFAULT 0,
     [PendingRemoteCleanupSessionId] bigint NULL DEFAULT 0,
-    [RowVersion] nvarchar(250) NULL,
+    [RowVersion] rowversion NOT NULL,
     [SessionId] bigint NULL DEFAULT 0,
     [SessionStatus] nvarchar(250) NULL,
     [UpdatedAtUtc] datetime NULL,
@@ -7199,7 +7357,6 @@ IF OBJECT_ID(N'dbo.TblWhatsAppDeviceConfig', N'U') IS NULL CREATE TABLE [dbo].[T
 IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'ConnectedNumber') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [ConnectedNumber] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'CreatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [CreatedAtUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'CreatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [CreatedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'DeviceConfigId') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [DeviceConfigId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'DeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [DeviceFingerprint] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'DeviceMode') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [DeviceMode] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'DispatcherFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [DispatcherFingerprint] nvarchar(250) NULL
@@ -7207,7 +7364,7 @@ IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'IsEnabled') IS NULL ALTER TABLE 
 IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'OriginalFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [OriginalFingerprint] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'PendingLocalCleanupSessionId') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [PendingLocalCleanupSessionId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'PendingRemoteCleanupSessionId') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [PendingRemoteCleanupSessionId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [RowVersion] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [RowVersion] rowversion NOT NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'SessionId') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [SessionId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'SessionStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [SessionStatus] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'UpdatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [UpdatedAtUtc] datetime NULL
@@ -7227,6 +7384,7 @@ IF OBJECT_ID(N'dbo.TblWhatsAppMediaBlob', N'U') IS NULL CREATE TABLE [dbo].[TblW
     [SafeFileName] nvarchar(250) NULL,
     [Sha256] nvarchar(250) NULL,
     [SizeBytes] bigint NULL DEFAULT 0,
+    [Status] nvarchar(250) NULL,
     [TemporaryBytes] varbinary(max) NULL)
 IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'BatchId') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [BatchId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'CompletedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [CompletedUtc] datetime NULL
@@ -7235,6 +7393,7 @@ IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'RetainUntilUtc') IS NULL ALTER TABL
 IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'SafeFileName') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [SafeFileName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'Sha256') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [Sha256] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'SizeBytes') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [SizeBytes] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'Status') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [Status] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'TemporaryBytes') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [TemporaryBytes] varbinary(max) NULL
 
 --[TblWhatsAppOutbox]
@@ -7303,7 +7462,7 @@ IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'UserMessage') IS NULL ALTER TABLE [dbo
 
 --[TblWhatsAppOutboxAttachment]
 IF OBJECT_ID(N'dbo.TblWhatsAppOutboxAttachment', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppOutboxAttachment] (
-    [AttachmentId] bigint NULL DEFAULT 0,
+    [AttachmentId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AttachmentKind] bigint NULL DEFAULT 0,
     [MediaBlobId] bigint NULL DEFAULT 0,
     [MimeType] bigint NULL DEFAULT 0,
@@ -7314,7 +7473,6 @@ IF OBJECT_ID(N'dbo.TblWhatsAppOutboxAttachment', N'U') IS NULL CREATE TABLE [dbo
     [Sha256] nvarchar(250) NULL,
     [SizeBytes] bigint NULL DEFAULT 0,
     [TemporaryBytes] varbinary(max) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'AttachmentId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [AttachmentId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'AttachmentKind') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [AttachmentKind] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'MediaBlobId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [MediaBlobId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'MimeType') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [MimeType] bigint NULL DEFAULT 0
@@ -7328,11 +7486,11 @@ IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'TemporaryBytes') IS NULL ALT
 
 --[TblWhatsAppOutboxEvent]
 IF OBJECT_ID(N'dbo.TblWhatsAppOutboxEvent', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppOutboxEvent] (
+    [EventId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AttemptNo] bigint NULL DEFAULT 0,
     [CreatedUtc] datetime2 NULL,
     [DeviceFingerprint] nvarchar(250) NULL,
     [DiagnosticCode] nvarchar(250) NULL,
-    [EventId] bigint NULL DEFAULT 0,
     [NextStatus] nvarchar(250) NULL,
     [OutboxId] bigint NULL DEFAULT 0,
     [PreviousStatus] nvarchar(250) NULL,
@@ -7342,7 +7500,6 @@ IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'AttemptNo') IS NULL ALTER TABLE [
 IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [CreatedUtc] datetime2 NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'DeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [DeviceFingerprint] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'DiagnosticCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [DiagnosticCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'EventId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [EventId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'NextStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [NextStatus] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'OutboxId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [OutboxId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'PreviousStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [PreviousStatus] nvarchar(250) NULL
@@ -7351,6 +7508,7 @@ IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'UserId') IS NULL ALTER TABLE [dbo
 
 --[TblWhatsAppTemplate]
 IF OBJECT_ID(N'dbo.TblWhatsAppTemplate', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppTemplate] (
+    [TemplateId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [CreatedByUser] nvarchar(250) NULL,
     [IsActive] bit NULL DEFAULT 0,
     [TemplateBody] nvarchar(max) NULL,
@@ -7552,14 +7710,8 @@ IF OBJECT_ID(N'dbo.TblGarmetraAmalNo', N'U') IS NULL CREATE TABLE [dbo].[TblGarm
 IF COL_LENGTH(N'dbo.TblGarmetraAmalNo', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblGarmetraAmalNo] ADD [SaveUser] bigint NULL
 
 --[TblItemGroupAndSheet]
-IF OBJECT_ID(N'dbo.TblItemGroupAndSheet', N'U') IS NULL CREATE TABLE [dbo].[TblItemGroupAndSheet] (
-    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ItemGroup] nvarchar(250) NULL,
-    [ItemGroupID] bigint NULL DEFAULT 0,
-    [SheetID] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblItemGroupAndSheet', N'ItemGroup') IS NULL ALTER TABLE [dbo].[TblItemGroupAndSheet] ADD [ItemGroup] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItemGroupAndSheet', N'ItemGroupID') IS NULL ALTER TABLE [dbo].[TblItemGroupAndSheet] ADD [ItemGroupID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblItemGroupAndSheet', N'SheetID') IS NULL ALTER TABLE [dbo].[TblItemGroupAndSheet] ADD [SheetID] bigint NULL DEFAULT 0
+-- The old item-group bootstrap stood here; the reader leaves this block out, and the item master migration
+-- that runs after this script builds the item categories.
 
 --[TblSecurity]
 IF OBJECT_ID(N'dbo.TblSecurity', N'U') IS NULL CREATE TABLE [dbo].[TblSecurity] (
@@ -7573,6 +7725,7 @@ IF OBJECT_ID(N'dbo.TblSecurity', N'U') IS NULL CREATE TABLE [dbo].[TblSecurity] 
     [AllowFatoraAjel] bit NULL DEFAULT 0,
     [AllowFatoraNaqdy] bit NULL DEFAULT 0,
     [AllowFinancialTxnApprove] bit NULL DEFAULT 0,
+    [AllowFiscalYearRollover] bit NULL DEFAULT 0,
     [AllowFiscalYearZeroOnly] bit NULL DEFAULT 0,
     [AllowLockDocument] bit NULL DEFAULT 0,
     [AllowOrderApproveLarge] bit NULL DEFAULT 0,
@@ -7584,22 +7737,31 @@ IF OBJECT_ID(N'dbo.TblSecurity', N'U') IS NULL CREATE TABLE [dbo].[TblSecurity] 
     [AllowPermitFromOrder] bit NULL DEFAULT 0,
     [AllowPermitOverdeliver] bit NULL DEFAULT 0,
     [AllowPermitPrices] bit NULL DEFAULT 0,
+    [AllowPostPriorYearAdjustment] bit NULL DEFAULT 0,
     [AllowPrepareFinancialStatements] bit NULL DEFAULT 0,
     [AllowPrintFatora] bit NULL DEFAULT 0,
     [AllowPrintTalabya] bit NULL DEFAULT 0,
     [AllowPurchaseVarianceAccept] bit NULL DEFAULT 0,
+    [AllowReopenFiscalYear] bit NULL DEFAULT 0,
     [AllowSameDatabaseClose] bit NULL DEFAULT 0,
+    [AllowSkipTreeNature] bit NULL DEFAULT 0,
+    [AllowSplitSubPack] bit NULL DEFAULT 0,
+    [AllowTelegramFreeSql] bit NULL DEFAULT 0,
     [AllowWebSyncManage] bit NULL DEFAULT 0,
     [BarAccountTransactions] bit NULL DEFAULT 0,
     [BarAllowConfirmGarmetraAmal] bit NULL DEFAULT 0,
+    [BarArchiveCenter] bit NULL DEFAULT 0,
+    [BarBackups] bit NULL DEFAULT 0,
     [BarBank] bit NULL DEFAULT 0,
     [BarBioTime] bit NULL DEFAULT 0,
     [BarBranch] bit NULL DEFAULT 0,
     [BarBranchReports] bit NULL DEFAULT 0,
     [BarChangeDocumentClassification] bit NULL DEFAULT 0,
     [BarConfidentialDocuments] bit NULL DEFAULT 0,
+    [BarCRM] bit NULL DEFAULT 0,
     [BarCurrencyEsalPay] bit NULL DEFAULT 0,
     [BarCurrencyEsalShra] bit NULL DEFAULT 0,
+    [BarCurrencySarf] bit NULL DEFAULT 0,
     [BarCustomer] bit NULL DEFAULT 0,
     [BarCustomerGroup] bit NULL DEFAULT 0,
     [BarEmployee] bit NULL DEFAULT 0,
@@ -7607,6 +7769,7 @@ IF OBJECT_ID(N'dbo.TblSecurity', N'U') IS NULL CREATE TABLE [dbo].[TblSecurity] 
     [BarEsalQabd] bit NULL DEFAULT 0,
     [BarEsalSarf] bit NULL DEFAULT 0,
     [BarEsalTahweel] bit NULL DEFAULT 0,
+    [BarFatoraAndHajez] bit NULL DEFAULT 0,
     [BarFatoraEntaj] bit NULL DEFAULT 0,
     [BarFatoraEstelam] bit NULL DEFAULT 0,
     [BarFatoraFirst] bit NULL DEFAULT 0,
@@ -7625,17 +7788,54 @@ IF OBJECT_ID(N'dbo.TblSecurity', N'U') IS NULL CREATE TABLE [dbo].[TblSecurity] 
     [BarFinalReport] bit NULL DEFAULT 0,
     [BarFinancialStatements] bit NULL DEFAULT 0,
     [BarFinancialTxn] bit NULL DEFAULT 0,
+    [BarFixedAssetCard] bit NULL DEFAULT 0,
+    [BarFixedAssetCenter] bit NULL DEFAULT 0,
+    [BarFixedAssetDepreciation] bit NULL DEFAULT 0,
+    [BarFixedAssetDisposal] bit NULL DEFAULT 0,
+    [BarFixedAssetInventoryTransfer] bit NULL DEFAULT 0,
+    [BarFixedAssetMovement] bit NULL DEFAULT 0,
+    [BarFixedAssetMovementDelete] bit NULL DEFAULT 0,
+    [BarFixedAssetReports] bit NULL DEFAULT 0,
+    [BarFixedAssetTypes] bit NULL DEFAULT 0,
     [BarGarmetraAmal] bit NULL DEFAULT 0,
     [BarGarmetraAmalHaraka] bit NULL DEFAULT 0,
     [BarHospitalAdmissionBoard] bit NULL DEFAULT 0,
     [BarHospitalAmalya] bit NULL DEFAULT 0,
+    [BarHospitalAmalyaHaraka] bit NULL DEFAULT 0,
+    [BarHospitalCompany] bit NULL DEFAULT 0,
+    [BarHospitalCompanyHaraka] bit NULL DEFAULT 0,
+    [BarHospitalCompanyNisba] bit NULL DEFAULT 0,
+    [BarHospitalDoctor] bit NULL DEFAULT 0,
+    [BarHospitalDoctorCard] bit NULL DEFAULT 0,
+    [BarHospitalDoctorEiada] bit NULL DEFAULT 0,
+    [BarHospitalDoctorHaraka] bit NULL DEFAULT 0,
+    [BarHospitalDoctorItemNisba] bit NULL DEFAULT 0,
+    [BarHospitalDoctorNisba] bit NULL DEFAULT 0,
+    [BarHospitalDoctorReport] bit NULL DEFAULT 0,
+    [BarHospitalEiada] bit NULL DEFAULT 0,
+    [BarHospitalEiadaHaraka] bit NULL DEFAULT 0,
+    [BarHospitalEsalSick] bit NULL DEFAULT 0,
+    [BarHospitalEsteqbalHaraka] bit NULL DEFAULT 0,
+    [BarHospitalFileEnter] bit NULL DEFAULT 0,
+    [BarHospitalItem] bit NULL DEFAULT 0,
+    [BarHospitalKhedma] bit NULL DEFAULT 0,
+    [BarHospitalKhedmaHaraka] bit NULL DEFAULT 0,
+    [BarHospitalLabDevice] bit NULL DEFAULT 0,
+    [BarHospitalLabNormal] bit NULL DEFAULT 0,
+    [BarHospitalLabResult] bit NULL DEFAULT 0,
     [BarHospitalNursing] bit NULL DEFAULT 0,
+    [BarHospitalOperationSchedule] bit NULL DEFAULT 0,
+    [BarHospitalOperationScheduleEdit] bit NULL DEFAULT 0,
+    [BarHospitalPriceNisba] bit NULL DEFAULT 0,
+    [BarHospitalRooms] bit NULL DEFAULT 0,
+    [BarHospitalSick] bit NULL DEFAULT 0,
+    [BarHospitalTreeHaraka] bit NULL DEFAULT 0,
     [BarInfo] bit NULL DEFAULT 0,
     [BarItem] bit NULL DEFAULT 0,
     [BarItemHaraka] bit NULL DEFAULT 0,
     [BarItemJard] bit NULL DEFAULT 0,
     [BarItemJardMemo] bit NULL DEFAULT 0,
-    [BarItemJardValueCorrection] int NULL DEFAULT 0,
+    [BarItemJardValueCorrection] bit NULL DEFAULT 0,
     [BarItemMelsavel] bit NULL DEFAULT 0,
     [BarKhazena] bit NULL DEFAULT 0,
     [BarMakhzonHaraka] bit NULL DEFAULT 0,
@@ -7646,6 +7846,7 @@ IF OBJECT_ID(N'dbo.TblSecurity', N'U') IS NULL CREATE TABLE [dbo].[TblSecurity] 
     [BarOtherDaen] bit NULL DEFAULT 0,
     [BarOtherMaden] bit NULL DEFAULT 0,
     [BarParty] bit NULL DEFAULT 0,
+    [BarPayrollRun] bit NULL DEFAULT 0,
     [BarProject] bit NULL DEFAULT 0,
     [BarProjectAllocation] bit NULL DEFAULT 0,
     [BarProjectHaraka] bit NULL DEFAULT 0,
@@ -7658,15 +7859,18 @@ IF OBJECT_ID(N'dbo.TblSecurity', N'U') IS NULL CREATE TABLE [dbo].[TblSecurity] 
     [BarRoom] bit NULL DEFAULT 0,
     [BarRoomHaraka] bit NULL DEFAULT 0,
     [BarSecurity] bit NULL DEFAULT 0,
+    [BarSendSMS] bit NULL DEFAULT 0,
     [BarSetting] bit NULL DEFAULT 0,
     [BarSheet] bit NULL DEFAULT 0,
-    [BarShiftAnalysis] int NULL DEFAULT 0,
-    [BarShiftArchive] int NULL DEFAULT 0,
-    [BarShiftClose] int NULL DEFAULT 0,
-    [BarShiftJoin] int NULL DEFAULT 0,
-    [BarShiftOpen] int NULL DEFAULT 0,
-    [BarShiftUsers] int NULL DEFAULT 0,
+    [BarShiftAnalysis] bit NULL DEFAULT 0,
+    [BarShiftArchive] bit NULL DEFAULT 0,
+    [BarShiftClose] bit NULL DEFAULT 0,
+    [BarShiftJoin] bit NULL DEFAULT 0,
+    [BarShiftOpen] bit NULL DEFAULT 0,
+    [BarShiftUnlock] bit NULL DEFAULT 0,
+    [BarShiftUsers] bit NULL DEFAULT 0,
     [BarSilaAi] bit NULL DEFAULT 0,
+    [BarSilaTelegramBot] bit NULL DEFAULT 0,
     [BarSubLedger] bit NULL DEFAULT 0,
     [BarSubLedgerParties] bit NULL DEFAULT 0,
     [BarSubLedgerSetup] bit NULL DEFAULT 0,
@@ -7692,31 +7896,82 @@ IF OBJECT_ID(N'dbo.TblSecurity', N'U') IS NULL CREATE TABLE [dbo].[TblSecurity] 
     [BarWhatsApp] bit NULL DEFAULT 0,
     [CanFatoraPayDon] bit NULL DEFAULT 0,
     [CanFatoraShraDon] bit NULL DEFAULT 0,
-    [ChangeBranch] nvarchar(250) NULL,
-    [ChangeProject] nvarchar(250) NULL,
-    [ChangeSarPay] decimal(18,3) NULL DEFAULT 0,
-    [ChangeStore] bigint NULL DEFAULT 0,
-    [ChangeTreeCost] decimal(18,3) NULL DEFAULT 0,
+    [ChangeBranch] bit NULL DEFAULT 0,
+    [ChangeProject] bit NULL DEFAULT 0,
+    [ChangeSarPay] bit NULL DEFAULT 0,
+    [ChangeStore] bit NULL DEFAULT 0,
+    [ChangeTreeCost] bit NULL DEFAULT 0,
+    [ChArchiveAddendum] bit NULL DEFAULT 0,
+    [ChArchiveComment] bit NULL DEFAULT 0,
+    [ChArchiveEdit] bit NULL DEFAULT 0,
+    [ChArchiveGeneralManage] bit NULL DEFAULT 0,
+    [ChArchiveModerate] bit NULL DEFAULT 0,
+    [ChDeleteFat] bit NULL DEFAULT 0,
     [ChDeleteHaraka] bit NULL DEFAULT 0,
+    [ChDeleteSick] bit NULL DEFAULT 0,
+    [ChEditAlamalyat] bit NULL DEFAULT 0,
+    [ChEditFat] bit NULL DEFAULT 0,
     [ChEditHaraka] bit NULL DEFAULT 0,
+    [ChEditSick] bit NULL DEFAULT 0,
+    [ChPrintComEsal] bit NULL DEFAULT 0,
     [ChRemoveFatoraItem] bit NULL DEFAULT 0,
+    [ChStoreImages] bit NULL DEFAULT 0,
+    [ChStoreOrders] bit NULL DEFAULT 0,
+    [ChStorePrices] bit NULL DEFAULT 0,
+    [ChStorePublish] bit NULL DEFAULT 0,
+    [ChStoreSettings] bit NULL DEFAULT 0,
     [CurrAlkhasmNisba] nvarchar(250) NULL,
-    [FatoraType] bigint NULL DEFAULT 0,
+    [FatoraType] int NULL DEFAULT 0,
     [GroupName] nvarchar(250) NULL,
     [HideFatoraDetails] bit NULL DEFAULT 0,
-    [IDENTITY_INSERT] nvarchar(250) NULL,
     [PermissionInstanceID] uniqueidentifier NULL,
+    [RibbonPage_GarmetraAmal] bit NULL DEFAULT 0,
     [RibbonPageAlEsalat] bit NULL DEFAULT 0,
     [RibbonPageAlmakhzon] bit NULL DEFAULT 0,
     [RibbonPageCards] bit NULL DEFAULT 0,
     [RibbonPageFatora] bit NULL DEFAULT 0,
+    [RibbonPageFixedAssets] bit NULL DEFAULT 0,
     [RibbonPageGarmetraAmal] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Curr] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Customer] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Esal] bit NULL DEFAULT 0,
+    [RibbonPageGroup_EsalReports] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Factory] bit NULL DEFAULT 0,
+    [RibbonPageGroup_FixedAssetCards] bit NULL DEFAULT 0,
+    [RibbonPageGroup_FixedAssetOperations] bit NULL DEFAULT 0,
+    [RibbonPageGroup_FixedAssetReports] bit NULL DEFAULT 0,
+    [RibbonPageGroup_GarmetraAmal] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Hajez] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Haraka] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Hesabat] bit NULL DEFAULT 0,
+    [RibbonPageGroup_HesabatReport] bit NULL DEFAULT 0,
+    [RibbonPageGroup_HosbitalCards] bit NULL DEFAULT 0,
     [RibbonPageGroup_HospitalClinics] bit NULL DEFAULT 0,
     [RibbonPageGroup_HospitalClinicsReport] bit NULL DEFAULT 0,
     [RibbonPageGroup_HospitalInpatient] bit NULL DEFAULT 0,
     [RibbonPageGroup_HospitalInpatientReport] bit NULL DEFAULT 0,
+    [RibbonPageGroup_HospitalReport] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Makhzon] bit NULL DEFAULT 0,
+    [RibbonPageGroup_MakhzonFatora] bit NULL DEFAULT 0,
+    [RibbonPageGroup_MakhzonReports] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Pay] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Payroll] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Rooms] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Security] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Setting] bit NULL DEFAULT 0,
+    [RibbonPageGroup_ShiftAccounting] bit NULL DEFAULT 0,
+    [RibbonPageGroup_ShiftSetting] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Shra] bit NULL DEFAULT 0,
+    [RibbonPageGroup_TreeCards] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Welvezo] bit NULL DEFAULT 0,
+    [RibbonPageGroup_ÚStore] bit NULL DEFAULT 0,
     [RibbonPageHesaba] bit NULL DEFAULT 0,
+    [RibbonPageHesabat] bit NULL DEFAULT 0,
+    [RibbonPageHospitalCard] bit NULL DEFAULT 0,
+    [RibbonPageHospitalHaraka] bit NULL DEFAULT 0,
+    [RibbonPagePayroll] bit NULL DEFAULT 0,
     [RibbonPageRoom] bit NULL DEFAULT 0,
+    [RibbonPageSecurity] bit NULL DEFAULT 0,
     [RibbonPageSetting] bit NULL DEFAULT 0,
     [ShowAllBranches] bit NULL DEFAULT 0,
     [ShowAllDocument] bit NULL DEFAULT 0,
@@ -7724,14 +7979,17 @@ IF OBJECT_ID(N'dbo.TblSecurity', N'U') IS NULL CREATE TABLE [dbo].[TblSecurity] 
     [ShowHideProject] bit NULL DEFAULT 0,
     [ShowHideTree] bit NULL DEFAULT 0,
     [ShowHideTreeCost] bit NULL DEFAULT 0,
+    [ShowMarbleTechnicianWages] bit NULL DEFAULT 0,
     [ShowSarPay] bit NULL DEFAULT 0,
     [ShowUserShortCutButton] bit NULL DEFAULT 0,
     [SkipFatoraGarmetra] bit NULL DEFAULT 0,
     [SkipMaxMelsavel] bit NULL DEFAULT 0,
     [SkipProjectBudget] bit NULL DEFAULT 0,
-    [SubLedgerPickMode] bigint NULL DEFAULT 0,
-    [UserSarType] bigint NULL DEFAULT 0,
-    [UserSkipItemMelsavel] bigint NULL DEFAULT 0)
+    [SkipSerialNo] bit NULL DEFAULT 0,
+    [SubLedgerPickMode] int NULL DEFAULT 0,
+    [SwitchWorkBranch] bit NULL DEFAULT 0,
+    [UserSarType] int NULL DEFAULT 0,
+    [UserSkipItemMelsavel] bit NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowApproveFinancialStatements') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowApproveFinancialStatements] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowChangeCardKhazena') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowChangeCardKhazena] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowChangeEsalKhazena') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowChangeEsalKhazena] bit NULL DEFAULT 0
@@ -7741,6 +7999,7 @@ IF COL_LENGTH(N'dbo.TblSecurity', N'AllowCreateFromOrder') IS NULL ALTER TABLE [
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowFatoraAjel') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowFatoraAjel] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowFatoraNaqdy') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowFatoraNaqdy] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowFinancialTxnApprove') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowFinancialTxnApprove] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'AllowFiscalYearRollover') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowFiscalYearRollover] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowFiscalYearZeroOnly') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowFiscalYearZeroOnly] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowLockDocument') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowLockDocument] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowOrderApproveLarge') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowOrderApproveLarge] bit NULL DEFAULT 0
@@ -7752,22 +8011,31 @@ IF COL_LENGTH(N'dbo.TblSecurity', N'AllowOrderReopen') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowPermitFromOrder') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowPermitFromOrder] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowPermitOverdeliver') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowPermitOverdeliver] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowPermitPrices') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowPermitPrices] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'AllowPostPriorYearAdjustment') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowPostPriorYearAdjustment] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowPrepareFinancialStatements') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowPrepareFinancialStatements] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowPrintFatora') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowPrintFatora] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowPrintTalabya') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowPrintTalabya] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowPurchaseVarianceAccept') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowPurchaseVarianceAccept] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'AllowReopenFiscalYear') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowReopenFiscalYear] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowSameDatabaseClose') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowSameDatabaseClose] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'AllowSkipTreeNature') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowSkipTreeNature] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'AllowSplitSubPack') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowSplitSubPack] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'AllowTelegramFreeSql') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowTelegramFreeSql] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowWebSyncManage') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowWebSyncManage] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarAccountTransactions') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarAccountTransactions] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarAllowConfirmGarmetraAmal') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarAllowConfirmGarmetraAmal] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarArchiveCenter') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarArchiveCenter] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarBackups') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarBackups] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarBank') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarBank] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarBioTime') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarBioTime] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarBranch') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarBranch] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarBranchReports') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarBranchReports] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarChangeDocumentClassification') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarChangeDocumentClassification] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarConfidentialDocuments') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarConfidentialDocuments] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarCRM') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarCRM] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarCurrencyEsalPay') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarCurrencyEsalPay] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarCurrencyEsalShra') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarCurrencyEsalShra] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarCurrencySarf') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarCurrencySarf] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarCustomer') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarCustomer] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarCustomerGroup') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarCustomerGroup] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarEmployee') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarEmployee] bit NULL DEFAULT 0
@@ -7775,6 +8043,7 @@ IF COL_LENGTH(N'dbo.TblSecurity', N'BarEsalHaraka') IS NULL ALTER TABLE [dbo].[T
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarEsalQabd') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarEsalQabd] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarEsalSarf') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarEsalSarf] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarEsalTahweel') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarEsalTahweel] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarFatoraAndHajez') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarFatoraAndHajez] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarFatoraEntaj') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarFatoraEntaj] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarFatoraEstelam') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarFatoraEstelam] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarFatoraFirst') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarFatoraFirst] bit NULL DEFAULT 0
@@ -7793,17 +8062,54 @@ IF COL_LENGTH(N'dbo.TblSecurity', N'BarFatoraTempShra') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarFinalReport') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarFinalReport] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarFinancialStatements') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarFinancialStatements] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarFinancialTxn') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarFinancialTxn] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarFixedAssetCard') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarFixedAssetCard] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarFixedAssetCenter') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarFixedAssetCenter] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarFixedAssetDepreciation') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarFixedAssetDepreciation] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarFixedAssetDisposal') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarFixedAssetDisposal] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarFixedAssetInventoryTransfer') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarFixedAssetInventoryTransfer] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarFixedAssetMovement') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarFixedAssetMovement] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarFixedAssetMovementDelete') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarFixedAssetMovementDelete] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarFixedAssetReports') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarFixedAssetReports] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarFixedAssetTypes') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarFixedAssetTypes] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarGarmetraAmal') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarGarmetraAmal] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarGarmetraAmalHaraka') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarGarmetraAmalHaraka] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalAdmissionBoard') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalAdmissionBoard] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalAmalya') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalAmalya] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalAmalyaHaraka') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalAmalyaHaraka] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalCompany') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalCompany] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalCompanyHaraka') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalCompanyHaraka] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalCompanyNisba') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalCompanyNisba] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalDoctor') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalDoctor] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalDoctorCard') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalDoctorCard] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalDoctorEiada') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalDoctorEiada] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalDoctorHaraka') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalDoctorHaraka] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalDoctorItemNisba') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalDoctorItemNisba] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalDoctorNisba') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalDoctorNisba] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalDoctorReport') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalDoctorReport] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalEiada') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalEiada] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalEiadaHaraka') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalEiadaHaraka] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalEsalSick') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalEsalSick] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalEsteqbalHaraka') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalEsteqbalHaraka] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalFileEnter') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalFileEnter] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalItem') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalItem] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalKhedma') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalKhedma] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalKhedmaHaraka') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalKhedmaHaraka] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalLabDevice') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalLabDevice] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalLabNormal') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalLabNormal] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalLabResult') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalLabResult] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalNursing') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalNursing] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalOperationSchedule') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalOperationSchedule] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalOperationScheduleEdit') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalOperationScheduleEdit] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalPriceNisba') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalPriceNisba] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalRooms') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalRooms] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalSick') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalSick] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarHospitalTreeHaraka') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarHospitalTreeHaraka] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarInfo') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarInfo] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarItem') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarItem] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarItemHaraka') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarItemHaraka] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarItemJard') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarItemJard] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarItemJardMemo') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarItemJardMemo] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSecurity', N'BarItemJardValueCorrection') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarItemJardValueCorrection] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarItemJardValueCorrection') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarItemJardValueCorrection] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarItemMelsavel') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarItemMelsavel] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarKhazena') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarKhazena] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarMakhzonHaraka') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarMakhzonHaraka] bit NULL DEFAULT 0
@@ -7814,6 +8120,7 @@ IF COL_LENGTH(N'dbo.TblSecurity', N'BarMojmalDakhl') IS NULL ALTER TABLE [dbo].[
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarOtherDaen') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarOtherDaen] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarOtherMaden') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarOtherMaden] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarParty') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarParty] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarPayrollRun') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarPayrollRun] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarProject') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarProject] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarProjectAllocation') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarProjectAllocation] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarProjectHaraka') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarProjectHaraka] bit NULL DEFAULT 0
@@ -7826,15 +8133,18 @@ IF COL_LENGTH(N'dbo.TblSecurity', N'BarQaidTaswyaCard') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarRoom') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarRoom] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarRoomHaraka') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarRoomHaraka] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarSecurity') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarSecurity] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarSendSMS') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarSendSMS] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarSetting') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarSetting] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarSheet') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarSheet] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSecurity', N'BarShiftAnalysis') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarShiftAnalysis] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSecurity', N'BarShiftArchive') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarShiftArchive] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSecurity', N'BarShiftClose') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarShiftClose] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSecurity', N'BarShiftJoin') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarShiftJoin] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSecurity', N'BarShiftOpen') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarShiftOpen] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSecurity', N'BarShiftUsers') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarShiftUsers] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarShiftAnalysis') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarShiftAnalysis] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarShiftArchive') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarShiftArchive] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarShiftClose') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarShiftClose] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarShiftJoin') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarShiftJoin] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarShiftOpen') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarShiftOpen] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarShiftUnlock') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarShiftUnlock] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarShiftUsers') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarShiftUsers] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarSilaAi') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarSilaAi] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'BarSilaTelegramBot') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarSilaTelegramBot] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarSubLedger') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarSubLedger] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarSubLedgerParties') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarSubLedgerParties] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarSubLedgerSetup') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarSubLedgerSetup] bit NULL DEFAULT 0
@@ -7860,30 +8170,82 @@ IF COL_LENGTH(N'dbo.TblSecurity', N'BarWelvezoNaqlList') IS NULL ALTER TABLE [db
 IF COL_LENGTH(N'dbo.TblSecurity', N'BarWhatsApp') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [BarWhatsApp] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'CanFatoraPayDon') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [CanFatoraPayDon] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'CanFatoraShraDon') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [CanFatoraShraDon] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSecurity', N'ChangeBranch') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChangeBranch] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSecurity', N'ChangeProject') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChangeProject] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSecurity', N'ChangeSarPay') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChangeSarPay] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSecurity', N'ChangeStore') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChangeStore] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSecurity', N'ChangeTreeCost') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChangeTreeCost] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'ChangeBranch') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChangeBranch] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'ChangeProject') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChangeProject] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'ChangeSarPay') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChangeSarPay] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'ChangeStore') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChangeStore] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'ChangeTreeCost') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChangeTreeCost] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'ChArchiveAddendum') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChArchiveAddendum] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'ChArchiveComment') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChArchiveComment] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'ChArchiveEdit') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChArchiveEdit] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'ChArchiveGeneralManage') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChArchiveGeneralManage] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'ChArchiveModerate') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChArchiveModerate] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'ChDeleteFat') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChDeleteFat] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'ChDeleteHaraka') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChDeleteHaraka] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'ChDeleteSick') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChDeleteSick] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'ChEditAlamalyat') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChEditAlamalyat] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'ChEditFat') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChEditFat] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'ChEditHaraka') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChEditHaraka] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'ChEditSick') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChEditSick] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'ChPrintComEsal') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChPrintComEsal] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'ChRemoveFatoraItem') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChRemoveFatoraItem] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'ChStoreImages') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChStoreImages] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'ChStoreOrders') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChStoreOrders] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'ChStorePrices') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChStorePrices] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'ChStorePublish') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChStorePublish] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'ChStoreSettings') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ChStoreSettings] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'CurrAlkhasmNisba') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [CurrAlkhasmNisba] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSecurity', N'FatoraType') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [FatoraType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'FatoraType') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [FatoraType] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'GroupName') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [GroupName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSecurity', N'HideFatoraDetails') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [HideFatoraDetails] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'PermissionInstanceID') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [PermissionInstanceID] uniqueidentifier NULL
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPage_GarmetraAmal') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPage_GarmetraAmal] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageAlEsalat') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageAlEsalat] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageAlmakhzon') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageAlmakhzon] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageCards') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageCards] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageFatora') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageFatora] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageFixedAssets') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageFixedAssets] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGarmetraAmal') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGarmetraAmal] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_Curr') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_Curr] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_Customer') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_Customer] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_Esal') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_Esal] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_EsalReports') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_EsalReports] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_Factory') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_Factory] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_FixedAssetCards') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_FixedAssetCards] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_FixedAssetOperations') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_FixedAssetOperations] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_FixedAssetReports') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_FixedAssetReports] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_GarmetraAmal') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_GarmetraAmal] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_Hajez') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_Hajez] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_Haraka') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_Haraka] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_Hesabat') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_Hesabat] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_HesabatReport') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_HesabatReport] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_HosbitalCards') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_HosbitalCards] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_HospitalClinics') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_HospitalClinics] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_HospitalClinicsReport') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_HospitalClinicsReport] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_HospitalInpatient') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_HospitalInpatient] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_HospitalInpatientReport') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_HospitalInpatientReport] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_HospitalReport') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_HospitalReport] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_Makhzon') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_Makhzon] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_MakhzonFatora') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_MakhzonFatora] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_MakhzonReports') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_MakhzonReports] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_Pay') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_Pay] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_Payroll') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_Payroll] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_Rooms') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_Rooms] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_Security') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_Security] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_Setting') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_Setting] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_ShiftAccounting') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_ShiftAccounting] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_ShiftSetting') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_ShiftSetting] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_Shra') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_Shra] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_TreeCards') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_TreeCards] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_Welvezo') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_Welvezo] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageGroup_ÚStore') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageGroup_ÚStore] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageHesaba') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageHesaba] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageHesabat') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageHesabat] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageHospitalCard') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageHospitalCard] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageHospitalHaraka') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageHospitalHaraka] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPagePayroll') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPagePayroll] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageRoom') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageRoom] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageSecurity') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageSecurity] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageSetting') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageSetting] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'ShowAllBranches') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ShowAllBranches] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'ShowAllDocument') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ShowAllDocument] bit NULL DEFAULT 0
@@ -7891,14 +8253,17 @@ IF COL_LENGTH(N'dbo.TblSecurity', N'ShowAllTree') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblSecurity', N'ShowHideProject') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ShowHideProject] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'ShowHideTree') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ShowHideTree] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'ShowHideTreeCost') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ShowHideTreeCost] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'ShowMarbleTechnicianWages') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ShowMarbleTechnicianWages] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'ShowSarPay') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ShowSarPay] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'ShowUserShortCutButton') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [ShowUserShortCutButton] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'SkipFatoraGarmetra') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [SkipFatoraGarmetra] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'SkipMaxMelsavel') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [SkipMaxMelsavel] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'SkipProjectBudget') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [SkipProjectBudget] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSecurity', N'SubLedgerPickMode') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [SubLedgerPickMode] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSecurity', N'UserSarType') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [UserSarType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSecurity', N'UserSkipItemMelsavel') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [UserSkipItemMelsavel] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'SkipSerialNo') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [SkipSerialNo] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'SubLedgerPickMode') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [SubLedgerPickMode] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'SwitchWorkBranch') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [SwitchWorkBranch] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'UserSarType') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [UserSarType] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'UserSkipItemMelsavel') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [UserSkipItemMelsavel] bit NULL DEFAULT 0
 
 --[ViewTree]
 IF OBJECT_ID(N'dbo.ViewTree', N'V') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewTree] AS
@@ -7933,3 +8298,67 @@ SELECT t.TreeID, t.TreeParentID, t.TreeNum, t.TreeNumDoted, t.TreeName, t.TreeTy
     MAX(CASE WHEN c.AncestorLevel = 9 THEN c.AncestorName END) AS TreeName_10
 FROM dbo.TblTree t JOIN Chain c ON c.LeafID = t.TreeID
 GROUP BY t.TreeID, t.TreeParentID, t.TreeNum, t.TreeNumDoted, t.TreeName, t.TreeType, t.TreeLevel, t.TreeGroup, t.HideTree, t.Del')
+
+--[ViewFatora]
+IF OBJECT_ID(N'dbo.ViewFatora', N'V') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewFatora] AS
+SELECT f.FatoraID, f.DocumentType, f.DocumentNo, f.DocumentDate, f.SheetID, f.TreeID, t.TreeName, f.StoreID, f.CurrID, f.BranchID,
+    f.TreeCostID, f.FatoraTotal, f.FatoraAlkhasm, f.FatoraAlsafy, f.FatoraAlmadfo, f.FatoraAlbaqy, f.Del, f.DocumentWait, f.SaveUser,
+    h.IDNumber AS LineID, h.ItemID, ISNULL(h.ItemName, i.ItemName) AS ItemName, h.UnitID, h.Kmia AS Quantity, h.Sar AS Price,
+    ISNULL(h.Kmia, 0) * ISNULL(h.Sar, 0) AS Total
+FROM dbo.TblFatoraHaraka h
+JOIN dbo.TblFatora f ON f.FatoraID = h.FatoraID AND f.DocumentType = h.DocumentType
+LEFT JOIN dbo.TblItem i ON i.ItemID = h.ItemID
+LEFT JOIN dbo.TblTree t ON t.TreeID = f.TreeID')
+
+--[ViewAccountCardMembership]
+IF OBJECT_ID(N'dbo.ViewAccountCardMembership', N'V') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewAccountCardMembership] AS
+WITH Chain AS (
+    SELECT t.TreeID AS LeafID, t.TreeID AS AncestorID, COALESCE(t.CardParentOverrideID, t.TreeParentID) AS NextID, t.TreeLevel AS AncestorLevel, 0 AS Steps
+    FROM dbo.TblTree t
+    UNION ALL
+    SELECT c.LeafID, p.TreeID, COALESCE(p.CardParentOverrideID, p.TreeParentID), p.TreeLevel, c.Steps + 1
+    FROM Chain c JOIN dbo.TblTree p ON p.TreeID = c.NextID
+    WHERE c.NextID <> 0 AND c.NextID <> c.AncestorID AND c.Steps < 12
+)
+SELECT c.LeafID AS TreeID, c.AncestorID AS CardThirdLevelID,
+    CASE WHEN EXISTS (SELECT 1 FROM dbo.TblTree ch WHERE COALESCE(ch.CardParentOverrideID, ch.TreeParentID) = c.LeafID) THEN 0 ELSE 1 END AS IsCardLeaf
+FROM Chain c
+WHERE c.AncestorLevel = 2')
+
+--[vw_AdmissionNo]
+IF OBJECT_ID(N'dbo.vw_AdmissionNo', N'V') IS NULL EXEC(N'CREATE VIEW [dbo].[vw_AdmissionNo] AS
+SELECT e.EnterNo, e.SickNo, s.SickName, s.TreeID,
+    ISNULL((SELECT CONVERT(nvarchar(20), t.TreeNum) + N''-'' + t.TreeName FROM dbo.TblTree t WHERE t.TreeID = s.TreeID), N'''') AS TreeNameText,
+    e.EnterDate, e.EiadaNo, e.DocNo
+FROM dbo.TblEwa e
+JOIN dbo.TblSick s ON s.SickNo = e.SickNo
+WHERE ISNULL(e.Del, 0) <> 1')
+
+--[sp_GetWaitUsingDrugsByAdmissionNo]
+IF OBJECT_ID(N'dbo.sp_GetWaitUsingDrugsByAdmissionNo', N'P') IS NULL EXEC(N'CREATE PROCEDURE [dbo].[sp_GetWaitUsingDrugsByAdmissionNo]
+    @EnterNo bigint
+AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT v.PrescriptionID, v.PresLineKey, v.PresItemID,
+        ISNULL(it.ItemName, ISNULL(v.MedicationName, N'''')) AS ItemName,
+        ISNULL(it.ItemName, ISNULL(v.MedicationName, N'''')) AS EwaaItemName,
+        ISNULL(v.PresQuantity, 0) AS PresQuantity,
+        ISNULL(v.PresQuantity, 0) AS EwaaQty,
+        LTRIM(RTRIM(ISNULL(v.Dose, N'''') + N'' '' + ISNULL(v.Frquency, N''''))) AS EwaaDose,
+        v.PrescriptionID AS EwaaPresNo,
+        CONVERT(nvarchar(10), p.SaveDate, 23) AS EwaaPresDate,
+        it.DefultItemBarcode
+    FROM dbo.TblMedicalPrescription p
+    JOIN dbo.TblPresVisit v ON v.PrescriptionID = p.PrescriptionID
+    LEFT JOIN dbo.TblItem it ON it.ItemID = v.PresItemID
+    WHERE p.EnterNo = @EnterNo
+        AND ISNULL(p.Del, 0) <> 1 AND ISNULL(v.Del, 0) = 0
+        AND ISNULL(v.PresItemID, 0) > 0
+        AND v.PresLineKey IS NOT NULL
+        AND NOT EXISTS (SELECT 1 FROM dbo.TblMedicalPrescriptionDispense d
+                        JOIN dbo.TblFatora f ON f.FatoraID = d.FatoraID AND f.DocumentType = d.DocumentType
+                        WHERE d.PrescriptionID = v.PrescriptionID AND d.PresLineKey = v.PresLineKey
+                            AND ISNULL(d.Del, 0) <> 1 AND ISNULL(f.Del, 0) <> 1)
+    ORDER BY p.PrescriptionID DESC, v.IDNumber;
+END')

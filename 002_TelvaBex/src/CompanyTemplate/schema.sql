@@ -2,56 +2,6 @@
 -- Batches are split on GO lines and run in one transaction. Tables that the program creates itself when it first needs
 -- them (IF OBJECT_ID(...) IS NULL CREATE TABLE ...) are left to it. Columns are nullable; flags and amounts default to 0.
 
-CREATE TABLE [dbo].[tblarchivegeneralevent] (
-    [Action] char(1) NULL,
-    [Description] nvarchar(max) NULL,
-    [FileID] bigint NULL DEFAULT 0,
-    [FolderID] bigint NULL DEFAULT 0,
-    [SaveUser] bigint NULL DEFAULT 0
-)
-GO
-
-CREATE TABLE [dbo].[tblinventoryrevaluationaudit] (
-    [MovementID] bigint NULL DEFAULT 0,
-    [NewCostTotal] decimal(18,3) NULL DEFAULT 0,
-    [NewUnitCost] decimal(18,3) NULL DEFAULT 0,
-    [OccurredAt] datetime NULL,
-    [OldCostTotal] decimal(18,3) NULL DEFAULT 0,
-    [OldUnitCost] decimal(18,3) NULL DEFAULT 0,
-    [TriggerDocumentType] bigint NULL DEFAULT 0,
-    [TriggerFatoraID] bigint NULL DEFAULT 0,
-    [UserID] bigint NULL DEFAULT 0
-)
-GO
-
-CREATE TABLE [dbo].[tbllabspecimenno] (
-    [SaveUser] bigint NULL DEFAULT 0
-)
-GO
-
-CREATE TABLE [dbo].[tblmanufacturingoperationaudit] (
-    [AfterSnapshot] nvarchar(250) NULL,
-    [BeforeSnapshot] nvarchar(250) NULL,
-    [DocumentType] bigint NULL DEFAULT 0,
-    [FatoraID] bigint NULL DEFAULT 0,
-    [OccurredAt] datetime NULL,
-    [Operation] nvarchar(16) NULL,
-    [UserID] bigint NULL DEFAULT 0
-)
-GO
-
-CREATE TABLE [dbo].[tblmedicalmedicationevent] (
-    [CreatedAt] datetime2 NULL,
-    [CreatedBy] nvarchar(100) NULL,
-    [EventType] nvarchar(40) NULL,
-    [NewStatus] nvarchar(250) NULL,
-    [OldStatus] nvarchar(250) NULL,
-    [PrescriptionID] bigint NULL DEFAULT 0,
-    [Reason] varchar(40) NULL,
-    [ScheduleID] bigint NULL DEFAULT 0
-)
-GO
-
 CREATE TABLE [dbo].[TblAccountTransaction] (
     [AccountTreeID] bigint NULL DEFAULT 0,
     [Amount] decimal(18,3) NULL DEFAULT 0,
@@ -81,6 +31,9 @@ CREATE TABLE [dbo].[TblAccountTxnCategory] (
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
     [SortOrder] int NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0
 )
@@ -140,6 +93,15 @@ CREATE TABLE [dbo].[TblArchiveFileMetadata] (
 )
 GO
 
+CREATE TABLE [dbo].[TblArchiveGeneralEvent] (
+    [Action] char(1) NULL,
+    [Description] nvarchar(max) NULL,
+    [FileID] bigint NULL DEFAULT 0,
+    [FolderID] bigint NULL DEFAULT 0,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
 CREATE TABLE [dbo].[TblArchiveIndexJob] (
     [ContentHash] nvarchar(250) NULL,
     [EngineVersion] int NULL DEFAULT 0,
@@ -160,12 +122,12 @@ CREATE TABLE [dbo].[TblArchiveIndexJob] (
 GO
 
 CREATE TABLE [dbo].[TblArchiveSearchPart] (
+    [PartID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Confidence] nvarchar(250) NULL,
     [IsOcr] bit NULL DEFAULT 0,
     [JobID] bigint NULL DEFAULT 0,
     [Location] nvarchar(250) NULL,
     [OriginalText] nvarchar(max) NULL,
-    [PartID] bigint NULL DEFAULT 0,
     [Position] nvarchar(250) NULL,
     [SearchText] nvarchar(max) NULL
 )
@@ -295,7 +257,7 @@ CREATE TABLE [dbo].[TblCrmAccess] (
     [CanSend] bit NULL DEFAULT 0,
     [Enabled] bigint NULL DEFAULT 0,
     [RoleCode] nvarchar(250) NULL,
-    [RowVersion] nvarchar(250) NULL,
+    [RowVersion] rowversion NOT NULL,
     [TeamId] bigint NULL DEFAULT 0,
     [UserNo] bigint NULL DEFAULT 0
 )
@@ -315,7 +277,8 @@ CREATE TABLE [dbo].[TblCrmActivity] (
     [OwnerUser] nvarchar(250) NULL,
     [PartyId] bigint NULL DEFAULT 0,
     [Priority] bigint NULL DEFAULT 0,
-    [RowVersion] nvarchar(250) NULL,
+    [RowVersion] rowversion NOT NULL,
+    [Status] nvarchar(250) NULL,
     [UpdatedUtc] datetime2 NULL
 )
 GO
@@ -330,7 +293,8 @@ CREATE TABLE [dbo].[TblCrmCase] (
     [OwnerUser] nvarchar(250) NULL,
     [PartyId] bigint NULL DEFAULT 0,
     [Priority] bigint NULL DEFAULT 0,
-    [ReopenCount] bigint NULL DEFAULT 0
+    [ReopenCount] bigint NULL DEFAULT 0,
+    [Status] nvarchar(250) NULL
 )
 GO
 
@@ -360,7 +324,8 @@ CREATE TABLE [dbo].[TblCrmDeal] (
     [QualifiedUtc] datetime NULL,
     [ResumeDate] datetime NULL,
     [SourceId] bigint NULL DEFAULT 0,
-    [StageId] bigint NULL DEFAULT 0
+    [StageId] bigint NULL DEFAULT 0,
+    [Status] nvarchar(250) NULL
 )
 GO
 
@@ -408,7 +373,7 @@ CREATE TABLE [dbo].[TblCrmLookup] (
     [ColorKey] nvarchar(250) NULL,
     [Kind] bigint NULL DEFAULT 0,
     [Name] nvarchar(250) NULL,
-    [RowVersion] nvarchar(250) NULL,
+    [RowVersion] rowversion NOT NULL,
     [SortOrder] int NULL DEFAULT 0
 )
 GO
@@ -448,13 +413,14 @@ GO
 CREATE TABLE [dbo].[TblCrmPreference] (
     [Kind] bigint NULL DEFAULT 0,
     [Name] nvarchar(250) NULL,
-    [RowVersion] nvarchar(250) NULL,
+    [RowVersion] rowversion NOT NULL,
     [UserNo] bigint NULL DEFAULT 0,
     [Value] decimal(18,3) NULL DEFAULT 0
 )
 GO
 
 CREATE TABLE [dbo].[TblCrmSettings] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [DefaultCreditDays] bigint NULL DEFAULT 0,
     [Enabled] nvarchar(250) NULL,
     [StaleDealDays] bigint NULL DEFAULT 0,
@@ -480,6 +446,7 @@ CREATE TABLE [dbo].[TblCrmVisit] (
     [Notes] nvarchar(max) NULL,
     [PartyId] bigint NULL DEFAULT 0,
     [PhotoFileID] bigint NULL DEFAULT 0,
+    [Source] nvarchar(250) NULL,
     [UserNo] bigint NULL DEFAULT 0
 )
 GO
@@ -504,8 +471,8 @@ CREATE TABLE [dbo].[TblCurrency] (
 GO
 
 CREATE TABLE [dbo].[TblCurrencyEsalCharge] (
+    [ChargeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Amount] decimal(18,3) NULL DEFAULT 0,
-    [ChargeID] bigint NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
@@ -513,6 +480,9 @@ CREATE TABLE [dbo].[TblCurrencyEsalCharge] (
     [LoadOnCost] decimal(18,3) NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [PayTreeID] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
     [SortOrder] int NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0
 )
@@ -577,7 +547,13 @@ CREATE TABLE [dbo].[TblDoctorEncounter] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AssessmentSummary] nvarchar(250) NULL,
     [ChiefComplaint] nvarchar(250) NULL,
+    [CompletedDate] date NULL,
+    [CompletedTime] time(7) NULL,
+    [CompletedUser] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
@@ -595,6 +571,7 @@ CREATE TABLE [dbo].[TblDoctorEncounter] (
     [ParentEncounterID] bigint NULL DEFAULT 0,
     [PatientInstructions] nvarchar(250) NULL,
     [PlanSummary] nvarchar(250) NULL,
+    [RowVersion] rowversion NOT NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -602,6 +579,7 @@ CREATE TABLE [dbo].[TblDoctorEncounter] (
     [SignedDate] datetime NULL,
     [SignedTime] datetime NULL,
     [SignedUser] nvarchar(250) NULL,
+    [Status] nvarchar(250) NULL,
     [SubjectiveSummary] nvarchar(250) NULL,
     [VersionNo] nvarchar(250) NULL
 )
@@ -623,6 +601,9 @@ CREATE TABLE [dbo].[TblDoctorEncounterFieldValue] (
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
     [EncounterID] bigint NULL DEFAULT 0,
     [FieldKey] nvarchar(250) NULL,
     [FormID] bigint NULL DEFAULT 0,
@@ -659,6 +640,7 @@ CREATE TABLE [dbo].[TblDocumentClassificationSession] (
 GO
 
 CREATE TABLE [dbo].[TblDocumentClassificationShareOrigin] (
+    [Id] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [CloudArmedUtc] datetime NULL,
     [OriginID] bigint NULL DEFAULT 0,
     [Secret] nvarchar(250) NULL
@@ -666,16 +648,17 @@ CREATE TABLE [dbo].[TblDocumentClassificationShareOrigin] (
 GO
 
 CREATE TABLE [dbo].[TblDocumentClassificationSnapshotState] (
+    [Id] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Generation] nvarchar(250) NULL
 )
 GO
 
 CREATE TABLE [dbo].[TblDocumentLink] (
+    [LinkID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
-    [LinkID] bigint NULL DEFAULT 0,
     [LinkKind] bigint NULL DEFAULT 0,
     [Origin] nvarchar(250) NULL,
     [Qty] decimal(18,3) NULL DEFAULT 0,
@@ -976,16 +959,16 @@ CREATE TABLE [dbo].[TblFatoraCostSource] (
 GO
 
 CREATE TABLE [dbo].[TblFatoraExpense] (
+    [ExpenseID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Credit] decimal(18,3) NULL DEFAULT 0,
     [CurrCredit] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
-    [ExpenseID] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [Latin1_General_100_BIN2] nvarchar(250) NULL,
     [Note] nvarchar(max) NULL,
-    [RowVersion] nvarchar(250) NULL,
+    [RowVersion] rowversion NOT NULL,
     [SortOrder] int NULL DEFAULT 0,
     [SourceProductID] bigint NULL DEFAULT 0,
     [TemplateExpenseID] bigint NULL DEFAULT 0,
@@ -1055,7 +1038,6 @@ CREATE TABLE [dbo].[TblFatoraHaraka] (
     [ProjectID] bigint NULL DEFAULT 0,
     [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidID] bigint NULL DEFAULT 0,
-    [READCOMMITTED] nvarchar(250) NULL,
     [RecNote] nvarchar(max) NULL,
     [Sar] decimal(18,3) NULL DEFAULT 0,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -1063,6 +1045,7 @@ CREATE TABLE [dbo].[TblFatoraHaraka] (
     [SlahiaDate] date NULL,
     [StoreID] bigint NULL DEFAULT 0,
     [StoreName] nvarchar(max) NULL,
+    [Sum] decimal(18,3) NULL DEFAULT 0,
     [SumAlmadfo] nvarchar(250) NULL,
     [TreeCostID] bigint NULL DEFAULT 0,
     [UnitID] bigint NULL DEFAULT 0,
@@ -1219,7 +1202,6 @@ CREATE TABLE [dbo].[TblGroupAndSheet] (
 GO
 
 CREATE TABLE [dbo].[TblHospitalTemplateMap] (
-    [TargetID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
@@ -1229,6 +1211,7 @@ CREATE TABLE [dbo].[TblHospitalTemplateMap] (
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [SourceKey] nvarchar(250) NULL,
+    [TargetID] bigint NULL DEFAULT 0,
     [TemplateKey] nvarchar(250) NULL
 )
 GO
@@ -1260,9 +1243,9 @@ CREATE TABLE [dbo].[TblInfo] (
 GO
 
 CREATE TABLE [dbo].[TblInventoryEffectiveMovementLink] (
+    [EffectiveMovementLinkID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Accepted] nvarchar(250) NULL,
     [EffectiveDate] datetime NULL,
-    [EffectiveMovementLinkID] bigint NULL DEFAULT 0,
     [EventKind] bigint NULL DEFAULT 0,
     [NativeDocumentType] bigint NULL DEFAULT 0,
     [NativeFatoraID] bigint NULL DEFAULT 0,
@@ -1279,6 +1262,19 @@ CREATE TABLE [dbo].[TblInventoryEffectiveMovementLink] (
     [SourceMovementID] bigint NULL DEFAULT 0,
     [SourceRevision] nvarchar(250) NULL,
     [ValueDirection] decimal(18,3) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblInventoryRevaluationAudit] (
+    [MovementID] bigint NULL DEFAULT 0,
+    [NewCostTotal] decimal(18,3) NULL DEFAULT 0,
+    [NewUnitCost] decimal(18,3) NULL DEFAULT 0,
+    [OccurredAt] datetime NULL,
+    [OldCostTotal] decimal(18,3) NULL DEFAULT 0,
+    [OldUnitCost] decimal(18,3) NULL DEFAULT 0,
+    [TriggerDocumentType] bigint NULL DEFAULT 0,
+    [TriggerFatoraID] bigint NULL DEFAULT 0,
+    [UserID] bigint NULL DEFAULT 0
 )
 GO
 
@@ -1365,21 +1361,13 @@ CREATE TABLE [dbo].[TblItem] (
     [IsKashf] bit NULL DEFAULT 0,
     [IsMorajaa] bit NULL DEFAULT 0,
     [IsRoom] bit NULL DEFAULT 0,
-    [ItemAltasnef] nvarchar(250) NULL,
     [ItemAlwasf] nvarchar(max) NULL,
     [ItemBarcode] nvarchar(250) NULL,
     [ItemBarPrinter] nvarchar(250) NULL,
-    [ItemCategoryID] bigint NULL DEFAULT 0,
-    [ItemClassificationID] bigint NULL DEFAULT 0,
-    [ItemCode] nvarchar(50) NULL,
     [ItemCost] decimal(21,6) NULL DEFAULT 0,
     [ItemCurrID] bigint NULL DEFAULT 0,
-    [ItemFilterClassificationID] bigint NULL DEFAULT 0,
-    [ItemFilterGroupID] bigint NULL DEFAULT 0,
     [ItemForma] nvarchar(250) NULL,
     [ItemFullName] nvarchar(250) NULL,
-    [ItemGroup] nvarchar(250) NULL,
-    [ItemGroupID] bigint NULL DEFAULT 0,
     [ItemHasSerialNumber] nvarchar(250) NULL,
     [ItemHasSlahia] nvarchar(250) NULL,
     [ItemImage] varbinary(max) NULL,
@@ -1415,8 +1403,8 @@ CREATE TABLE [dbo].[TblItem] (
     [MontajColor5] nvarchar(250) NULL,
     [Name] nvarchar(250) NULL,
     [Number] bigint NULL DEFAULT 0,
-    [OPTIMIZE] nvarchar(250) NULL,
     [ParentName] nvarchar(250) NULL,
+    [RoomCareType] bigint NULL DEFAULT 0,
     [RoomCount] bigint NULL DEFAULT 0,
     [RoomFloor] nvarchar(250) NULL,
     [RoomNo] bigint NULL DEFAULT 0,
@@ -1427,7 +1415,6 @@ CREATE TABLE [dbo].[TblItem] (
     [Stock] nvarchar(250) NULL,
     [TreeID] bigint NULL DEFAULT 0,
     [UnitID] bigint NULL DEFAULT 0,
-    [UNKNOWN] nvarchar(250) NULL,
     [Value] decimal(18,3) NULL DEFAULT 0
 )
 GO
@@ -1438,14 +1425,6 @@ CREATE TABLE [dbo].[TblItemGift] (
     [ItemIDGift] nvarchar(250) NULL,
     [ItemKmiaGift] nvarchar(250) NULL,
     [ItemKmiaToGift] nvarchar(250) NULL
-)
-GO
-
-CREATE TABLE [dbo].[TblItemGroupAndSheet] (
-    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ItemGroup] nvarchar(250) NULL,
-    [ItemGroupID] bigint NULL DEFAULT 0,
-    [SheetID] bigint NULL DEFAULT 0
 )
 GO
 
@@ -1600,6 +1579,7 @@ CREATE TABLE [dbo].[TblLabDeviceMessage] (
     [ReceivedAt] datetime NULL,
     [RemoteIp] nvarchar(250) NULL,
     [SampleID] bigint NULL DEFAULT 0,
+    [Status] nvarchar(250) NULL,
     [TotalLength] decimal(18,3) NULL DEFAULT 0
 )
 GO
@@ -1622,6 +1602,7 @@ CREATE TABLE [dbo].[TblLabDeviceResult] (
     [ResolvedAt] datetime NULL,
     [ResolvedBy] nvarchar(250) NULL,
     [SpecimenID] bigint NULL DEFAULT 0,
+    [Status] nvarchar(250) NULL,
     [StatusReason] nvarchar(max) NULL,
     [TargetUnit] nvarchar(250) NULL,
     [TemplateFieldID] bigint NULL DEFAULT 0
@@ -1808,6 +1789,7 @@ CREATE TABLE [dbo].[TblLabResultApproval] (
 GO
 
 CREATE TABLE [dbo].[TblLabResultLineApproval] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ApprovedAt] datetime NULL,
     [ApprovedBy] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
@@ -1964,16 +1946,16 @@ CREATE TABLE [dbo].[TblLabServiceReportGroup] (
 GO
 
 CREATE TABLE [dbo].[TblLabServiceTemplateMap] (
-    [TemplateID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
-    [IDNumber] bigint NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
-    [SaveUser] bigint NULL DEFAULT 0
+    [SaveUser] bigint NULL DEFAULT 0,
+    [TemplateID] bigint NULL DEFAULT 0
 )
 GO
 
@@ -1981,7 +1963,7 @@ CREATE TABLE [dbo].[TblLabSpecimen] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AccessionNo] bigint NULL DEFAULT 0,
     [AccessionText] nvarchar(max) NULL,
-    [CollectedAt] datetime NULL,
+    [CollectedAt] datetime2(7) NULL,
     [DailyDate] datetime NULL,
     [DailyNo] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
@@ -2019,7 +2001,16 @@ CREATE TABLE [dbo].[TblLabSpecimenDayNo] (
 )
 GO
 
+CREATE TABLE [dbo].[TblLabSpecimenNo] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0
+)
+GO
+
 CREATE TABLE [dbo].[TblLabSpecimenService] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
@@ -2090,9 +2081,9 @@ CREATE TABLE [dbo].[TblManufacturingBatch] (
 GO
 
 CREATE TABLE [dbo].[TblManufacturingBatchContribution] (
+    [ContributionID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ActualBaseQuantity] decimal(18,3) NULL DEFAULT 0,
     [ActualCost] decimal(18,3) NULL DEFAULT 0,
-    [ContributionID] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [OutputLineID] bigint NULL DEFAULT 0,
@@ -2128,8 +2119,8 @@ CREATE TABLE [dbo].[TblManufacturingBatchOutput] (
 GO
 
 CREATE TABLE [dbo].[TblManufacturingDemandLink] (
+    [DemandLinkID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
-    [DemandLinkID] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [IsCommitted] bit NULL DEFAULT 0,
@@ -2142,15 +2133,26 @@ CREATE TABLE [dbo].[TblManufacturingDemandLink] (
 GO
 
 CREATE TABLE [dbo].[TblManufacturingDemandReturnMap] (
+    [ReturnMapID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [Quantity] decimal(18,3) NULL DEFAULT 0,
     [ReturnDocumentType] bigint NULL DEFAULT 0,
     [ReturnFatoraID] bigint NULL DEFAULT 0,
-    [ReturnMapID] bigint NULL DEFAULT 0,
     [ReturnMovementID] bigint NULL DEFAULT 0,
     [SourceDocumentType] bigint NULL DEFAULT 0,
     [SourceFatoraID] bigint NULL DEFAULT 0,
     [SourceMovementID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblManufacturingOperationAudit] (
+    [AfterSnapshot] nvarchar(250) NULL,
+    [BeforeSnapshot] nvarchar(250) NULL,
+    [DocumentType] bigint NULL DEFAULT 0,
+    [FatoraID] bigint NULL DEFAULT 0,
+    [OccurredAt] datetime NULL,
+    [Operation] nvarchar(16) NULL,
+    [UserID] bigint NULL DEFAULT 0
 )
 GO
 
@@ -2170,19 +2172,19 @@ CREATE TABLE [dbo].[TblManufacturingReviewOccurrence] (
 GO
 
 CREATE TABLE [dbo].[TblManufacturingSourceRevision] (
+    [RevisionID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ChildDocumentType] bigint NULL DEFAULT 0,
     [ChildFatoraID] bigint NULL DEFAULT 0,
     [LogicalOrderMovementID] bigint NULL DEFAULT 0,
     [ParentDocumentType] bigint NULL DEFAULT 0,
     [ParentFatoraID] bigint NULL DEFAULT 0,
-    [RevisionID] uniqueidentifier NULL,
     [RootDocumentType] bigint NULL DEFAULT 0,
     [RootFatoraID] bigint NULL DEFAULT 0
 )
 GO
 
 CREATE TABLE [dbo].[TblMarbleAccrual] (
-    [AccrualID] bigint NULL DEFAULT 0,
+    [AccrualID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
@@ -2341,7 +2343,6 @@ CREATE TABLE [dbo].[TblMarbleService] (
 GO
 
 CREATE TABLE [dbo].[TblMarbleTechnicianRate] (
-    [TechnicianTreeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
@@ -2354,6 +2355,7 @@ CREATE TABLE [dbo].[TblMarbleTechnicianRate] (
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [ServiceItemID] bigint NULL DEFAULT 0,
+    [TechnicianTreeID] bigint NULL DEFAULT 0,
     [WageKind] bigint NULL DEFAULT 0,
     [WageRate] decimal(18,3) NULL DEFAULT 0,
     [WageUnit] nvarchar(250) NULL
@@ -2388,6 +2390,19 @@ CREATE TABLE [dbo].[TblMarbleWastePosting] (
 )
 GO
 
+CREATE TABLE [dbo].[TblMedicalMedicationEvent] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreatedAt] datetime2 NULL,
+    [CreatedBy] nvarchar(100) NULL,
+    [EventType] nvarchar(40) NULL,
+    [NewStatus] nvarchar(250) NULL,
+    [OldStatus] nvarchar(250) NULL,
+    [PrescriptionID] bigint NULL DEFAULT 0,
+    [Reason] varchar(40) NULL,
+    [ScheduleID] bigint NULL DEFAULT 0
+)
+GO
+
 CREATE TABLE [dbo].[TblMedicalMedicationSchedule] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
@@ -2404,7 +2419,7 @@ CREATE TABLE [dbo].[TblMedicalMedicationSchedule] (
     [GivenTime] datetime NULL,
     [GivenUser] nvarchar(250) NULL,
     [ItemID] bigint NULL DEFAULT 0,
-    [LineKey] nvarchar(250) NULL,
+    [LineKey] uniqueidentifier NULL,
     [MedicationName] nvarchar(250) NULL,
     [Note] nvarchar(max) NULL,
     [PrescriptionID] bigint NULL DEFAULT 0,
@@ -2415,21 +2430,26 @@ CREATE TABLE [dbo].[TblMedicalMedicationSchedule] (
     [ScheduledDate] datetime NULL,
     [ScheduledTime] datetime NULL,
     [SickNo] bigint NULL DEFAULT 0,
-    [SkipReason] nvarchar(250) NULL
+    [SkipReason] nvarchar(250) NULL,
+    [Status] nvarchar(250) NULL
 )
 GO
 
 CREATE TABLE [dbo].[TblMedicalNursingNote] (
+    [NoteID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [BloodPressure] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [EnterNo] bigint NULL DEFAULT 0,
     [NoteAt] datetime NULL,
-    [NoteID] uniqueidentifier NULL,
     [NoteText] nvarchar(max) NULL,
     [NurseUser] nvarchar(250) NULL,
     [Oxygen] nvarchar(250) NULL,
     [Pulse] nvarchar(250) NULL,
     [Respiration] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SickNo] bigint NULL DEFAULT 0,
     [Temperature] nvarchar(250) NULL
 )
 GO
@@ -2452,17 +2472,18 @@ CREATE TABLE [dbo].[TblMedicalPrescription] (
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
-    [SickNo] bigint NULL DEFAULT 0
+    [SickNo] bigint NULL DEFAULT 0,
+    [Status] nvarchar(250) NULL
 )
 GO
 
 CREATE TABLE [dbo].[TblMedicalPrescriptionDispense] (
+    [DispenseID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
-    [DispenseID] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [PrescriptionID] bigint NULL DEFAULT 0,
-    [PresLineKey] nvarchar(250) NULL,
+    [PresLineKey] uniqueidentifier NULL,
     [Qty] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -2503,16 +2524,17 @@ CREATE TABLE [dbo].[TblMedicalServiceExecution] (
     [MedicalServiceID] uniqueidentifier NULL,
     [Quantity] decimal(18,3) NULL DEFAULT 0,
     [RequestedDate] datetime NULL,
-    [RowVersion] nvarchar(250) NULL,
+    [RowVersion] rowversion NOT NULL,
     [SickNo] bigint NULL DEFAULT 0,
     [SourceEncounterID] bigint NULL DEFAULT 0,
+    [Status] nvarchar(250) NULL,
     [UpdatedAt] datetime2(7) NULL,
     [UpdatedBy] nvarchar(250) NULL
 )
 GO
 
 CREATE TABLE [dbo].[TblMedicalServiceInvoiceState] (
-    [AttemptID] bigint NULL DEFAULT 0,
+    [AttemptID] uniqueidentifier NULL,
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [IsPublishing] bit NULL DEFAULT 0,
@@ -2589,6 +2611,7 @@ CREATE TABLE [dbo].[TblOperationSchedule] (
     [SaveUser] bigint NULL DEFAULT 0,
     [ScheduleDate] datetime NULL,
     [SickNo] bigint NULL DEFAULT 0,
+    [Status] nvarchar(250) NULL,
     [SurgeonDocNo] bigint NULL DEFAULT 0,
     [TeamText] nvarchar(max) NULL,
     [TimeFrom] nvarchar(250) NULL,
@@ -2641,6 +2664,7 @@ CREATE TABLE [dbo].[TblPartyContact] (
 GO
 
 CREATE TABLE [dbo].[TblPartyLink] (
+    [LinkID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ControlTreeID] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
@@ -2650,7 +2674,6 @@ CREATE TABLE [dbo].[TblPartyLink] (
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [IsCurrent] bit NULL DEFAULT 0,
-    [LinkID] bigint NULL DEFAULT 0,
     [PartyID] bigint NULL DEFAULT 0,
     [PartyType] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
@@ -2729,7 +2752,8 @@ CREATE TABLE [dbo].[TblPatientProblemList] (
     [OnsetDate] datetime NULL,
     [ProblemName] nvarchar(250) NULL,
     [Severity] varchar(20) NULL,
-    [SickNo] bigint NULL DEFAULT 0
+    [SickNo] bigint NULL DEFAULT 0,
+    [Status] nvarchar(250) NULL
 )
 GO
 
@@ -2742,6 +2766,7 @@ CREATE TABLE [dbo].[TblPresDuration] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [Duration] nvarchar(250) NULL,
+    [DurationCode] nvarchar(250) NULL,
     [DurationDays] bigint NULL DEFAULT 0
 )
 GO
@@ -2752,6 +2777,7 @@ CREATE TABLE [dbo].[TblPresFrquency] (
     [Del] int NULL DEFAULT 0,
     [FrequencyCode] nvarchar(250) NULL,
     [Frquency] nvarchar(250) NULL,
+    [IntervalHours] bigint NULL DEFAULT 0,
     [IsAsNeeded] bit NULL DEFAULT 0,
     [IsStat] bit NULL DEFAULT 0,
     [TimesPerDay] bigint NULL DEFAULT 0
@@ -2772,15 +2798,13 @@ GO
 
 CREATE TABLE [dbo].[TblPresVisit] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [BASE64] nvarchar(250) NULL,
-    [BINARY] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
+    [DocNote] nvarchar(max) NULL,
     [Dose] nvarchar(250) NULL,
     [Duration] nvarchar(250) NULL,
-    [ELEMENTS] nvarchar(250) NULL,
     [FatoraID] bigint NULL DEFAULT 0,
     [Frquency] nvarchar(250) NULL,
     [MedicationId] bigint NULL DEFAULT 0,
@@ -2789,13 +2813,12 @@ CREATE TABLE [dbo].[TblPresVisit] (
     [PresDurationDays] bigint NULL DEFAULT 0,
     [PresFrequencyCode] nvarchar(250) NULL,
     [PresItemID] bigint NULL DEFAULT 0,
-    [PresLineKey] nvarchar(250) NULL,
+    [PresLineKey] uniqueidentifier NULL,
     [PresQuantity] decimal(18,3) NULL DEFAULT 0,
     [PresStartDate] datetime NULL,
     [PresStartTime] datetime NULL,
     [PresTimesPerDay] bigint NULL DEFAULT 0,
-    [Route] nvarchar(250) NULL,
-    [XSINIL] nvarchar(250) NULL
+    [Route] nvarchar(250) NULL
 )
 GO
 
@@ -2848,19 +2871,35 @@ GO
 CREATE TABLE [dbo].[TblProgSetting] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AdminNote] nvarchar(max) NULL,
+    [AllowGift] bit NULL DEFAULT 0,
     [AllowLocalUpdate] bit NULL DEFAULT 0,
     [AllowQaidMaly] bit NULL DEFAULT 0,
     [AllowSlahiaDate] bit NULL DEFAULT 0,
     [AllowStore] bit NULL DEFAULT 0,
+    [AllowTaqreep] bit NULL DEFAULT 0,
     [AllowUnit] bit NULL DEFAULT 0,
+    [AlowRepeateItem] bit NULL DEFAULT 0,
     [ArchivePrepareMode] bigint NULL DEFAULT 0,
-    [AsasAltahmel] nvarchar(250) NULL,
-    [AutoUpdateCheck] bit NULL DEFAULT 0,
+    [AsasAltahmel] decimal(18,3) NULL DEFAULT 0,
+    [AskCurrencyRate] bit NULL DEFAULT 0,
+    [AutoFatoraTempShra] bit NULL DEFAULT 0,
+    [AutoUpdateCheck] bit NULL,
     [BackupIntervalHours] bigint NULL DEFAULT 0,
     [BackupPath] nvarchar(250) NULL,
+    [BarcodeReaderImagePath] nvarchar(250) NULL,
+    [BioDatabaseName] nvarchar(250) NULL,
+    [BioPassword] nvarchar(250) NULL,
+    [BioServerName] nvarchar(250) NULL,
+    [BioTimeServerType] int NULL DEFAULT 0,
+    [BioTimeUrl] nvarchar(250) NULL,
+    [BioTimeVersion] nvarchar(250) NULL,
+    [BioUserName] nvarchar(250) NULL,
     [CardMasrofNisba] decimal(18,3) NULL DEFAULT 0,
+    [CasherPrinter] nvarchar(250) NULL,
     [ChFatoraBarcode] bit NULL DEFAULT 0,
-    [CodeLabelSize] nvarchar(250) NULL,
+    [ChFatoraLiveEnter] bit NULL DEFAULT 0,
+    [ChSmartItemSearch] bit NULL DEFAULT 0,
+    [CodeLabelSize] int NULL DEFAULT 0,
     [CodePrinter] nvarchar(250) NULL,
     [CompanyMessage] nvarchar(max) NULL,
     [CostAsSarShra] decimal(18,3) NULL DEFAULT 0,
@@ -2871,44 +2910,60 @@ CREATE TABLE [dbo].[TblProgSetting] (
     [DecimalsPrice] decimal(18,3) NULL DEFAULT 0,
     [DecimalsQuantity] decimal(18,3) NULL DEFAULT 0,
     [DecimalsRate] decimal(18,3) NULL DEFAULT 0,
+    [defult_curr] nvarchar(250) NULL,
+    [DefultUnity] int NULL DEFAULT 0,
     [DeskSlimmingEnabled] bit NULL DEFAULT 0,
     [DesktopOfflineMaxDays] bigint NULL DEFAULT 0,
     [DesktopOfflineMirrorPath] nvarchar(250) NULL,
     [DesktopOfflineOnLoss] nvarchar(250) NULL,
-    [DocumentClassificationEnabled] bit NULL DEFAULT 0,
+    [DocumentClassificationEnabled] bit NULL,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [ElkhsmMenHesabarhanBahz] bit NULL DEFAULT 0,
     [EndSession] bigint NULL DEFAULT 0,
-    [EnterFatoraGarmetra] nvarchar(250) NULL,
+    [EntajCostQema] decimal(18,3) NULL DEFAULT 0,
+    [EnterFatoraGarmetra] int NULL DEFAULT 0,
     [EnterProject] nvarchar(250) NULL,
-    [EnterTreeCost] decimal(18,3) NULL DEFAULT 0,
-    [GroupTalabyaPrinter] nvarchar(250) NULL,
+    [EnterTreeCost] int NULL DEFAULT 0,
+    [EventTime] decimal(18,3) NULL DEFAULT 0,
+    [GroupTalabyaPrinter] bit NULL,
+    [HideFatoraDetails] bit NULL DEFAULT 0,
+    [HideFatoraQR] bit NULL DEFAULT 0,
     [HideTreeMelsavel] bit NULL DEFAULT 0,
+    [HomeAssistantURL] nvarchar(250) NULL,
     [HospitalAdmissionFileFeeItemID] bigint NULL DEFAULT 0,
+    [HospitalAutoRoomInvoice] bit NULL DEFAULT 0,
+    [HospitalMedicationOverdueMinutes] bigint NULL DEFAULT 0,
+    [HospitalPharmacySheetID] bigint NULL DEFAULT 0,
+    [HospitalStructuredPrescription] bit NULL DEFAULT 0,
+    [KeyDr] nvarchar(250) NULL,
     [LabExternalBilling] nvarchar(250) NULL,
     [LabExternalPostJournal] nvarchar(250) NULL,
     [LabExternalPriceSource] decimal(18,3) NULL DEFAULT 0,
     [LabLabelPrinter] nvarchar(250) NULL,
     [LabLabelsAtReception] nvarchar(250) NULL,
     [LegacyOrderLinkUi] nvarchar(250) NULL,
-    [ManufacturingEffectiveCorrection] nvarchar(250) NULL,
+    [ManufacturingEffectiveCorrection] bit NULL,
     [MarbleCatalogVersion] nvarchar(250) NULL,
     [MarbleExpenseTreeID] bigint NULL DEFAULT 0,
     [MarbleJournalSheetID] bigint NULL DEFAULT 0,
     [MarbleSchemaReady] bit NULL DEFAULT 0,
+    [MezanCode] int NULL DEFAULT 0,
+    [NewAfterSave] bit NULL DEFAULT 0,
     [OrderApprovalLimit] decimal(18,3) NULL DEFAULT 0,
-    [OrderAutoPermit] nvarchar(250) NULL,
+    [OrderAutoPermit] bit NULL,
     [OrderIssueInvoiceSheet] nvarchar(250) NULL,
     [OrderProductionCreditTree] decimal(18,3) NULL DEFAULT 0,
     [OrderProductionSheet] nvarchar(250) NULL,
     [OrderProductionValuation] nvarchar(250) NULL,
     [OrderReceiptInvoiceSheet] nvarchar(250) NULL,
-    [PaperType] bigint NULL DEFAULT 0,
-    [PrintAfterSave] nvarchar(250) NULL,
+    [PaperType] int NULL DEFAULT 0,
+    [PrintAfterSave] int NULL DEFAULT 0,
+    [PrintFatoraDirect] bit NULL DEFAULT 0,
     [ProgGroupNo] bigint NULL DEFAULT 0,
     [ProgLogOut] bigint NULL DEFAULT 0,
-    [ProjectBudgetAlertMode] bigint NULL DEFAULT 0,
+    [ProjectBudgetAlertMode] int NULL,
     [PurchaseVarianceTolerance] decimal(18,3) NULL DEFAULT 0,
     [ReligiousCityCode] nvarchar(32) NULL,
     [ReligiousDailyContentNotifications] bit NULL DEFAULT 0,
@@ -2917,36 +2972,58 @@ CREATE TABLE [dbo].[TblProgSetting] (
     [ReligiousPanelEnabled] bit NULL DEFAULT 0,
     [ReligiousPrayerNotifications] bit NULL DEFAULT 0,
     [SarSarf] decimal(18,3) NULL DEFAULT 0,
-    [SendDiagnosticsToSila] nvarchar(250) NULL,
+    [SearchWithOutEnter] bit NULL DEFAULT 0,
+    [SendDiagnosticsToSila] bit NULL DEFAULT 0,
+    [SendDiagnosticsToVelrato] bit NULL,
     [ServiceJobsEnabled] bit NULL DEFAULT 0,
     [ServiceJobWaitSeconds] bigint NULL DEFAULT 0,
+    [SetMandobSarNisbaPay] bit NULL DEFAULT 0,
+    [SetNisbaTreeByFatora] bit NULL DEFAULT 0,
+    [ShowAlbaad] int NULL DEFAULT 0,
+    [ShowMaxUnityKmia] bit NULL DEFAULT 0,
+    [ShowSadadForm] bit NULL DEFAULT 0,
+    [ShowTreeAsTreeCost] bit NULL DEFAULT 0,
+    [ShowUserShortCutButton] bit NULL DEFAULT 0,
     [SilaClassicShell] nvarchar(250) NULL,
     [SkipCheackItemMelsavel] bit NULL DEFAULT 0,
     [SkipSetItemOrHesabMelsavel] bigint NULL DEFAULT 0,
+    [SMSApiKey] nvarchar(250) NULL,
+    [SMSCallerID] nvarchar(250) NULL,
     [SMSLastMelsavelMessage] nvarchar(max) NULL,
+    [SMSSecretKey] nvarchar(250) NULL,
     [StopAutoBackup] bit NULL DEFAULT 0,
     [StopAutoClose] bit NULL DEFAULT 0,
+    [StopAutoSelectUnity] bit NULL DEFAULT 0,
     [SubLedgerPickMode] bigint NULL DEFAULT 0,
-    [SystemEdit_Marble] nvarchar(250) NULL,
-    [SystemEdit_PelteZa] nvarchar(250) NULL,
-    [SystemEdit_Resturant] nvarchar(250) NULL,
-    [SystemEdit_Welvezo] nvarchar(250) NULL,
-    [SystemType] bigint NULL DEFAULT 0,
-    [TreeJardType] bigint NULL DEFAULT 0,
-    [TreeType] bigint NULL DEFAULT 0,
+    [SystemEdit_Car] int NULL DEFAULT 0,
+    [SystemEdit_Gartefen] int NULL DEFAULT 0,
+    [SystemEdit_Marble] int NULL DEFAULT 0,
+    [SystemEdit_PelteZa] int NULL DEFAULT 0,
+    [SystemEdit_Resturant] int NULL DEFAULT 0,
+    [SystemEdit_Service] int NULL DEFAULT 0,
+    [SystemEdit_Welvezo] int NULL DEFAULT 0,
+    [SystemType] int NULL,
+    [TOKEN] nvarchar(250) NULL,
+    [TreeJardType] int NULL DEFAULT 0,
+    [TreeType] int NULL DEFAULT 0,
     [UseBranches] bit NULL DEFAULT 0,
     [UseCloudMailbox] bit NULL DEFAULT 0,
-    [UseCostCenters] bit NULL DEFAULT 0,
+    [UseCostCenters] bit NULL,
     [UseDesktopOffline] bit NULL DEFAULT 0,
-    [UseItemExpiryDates] bit NULL DEFAULT 0,
+    [UseItemExpiryDates] bit NULL,
+    [UseNewMainShell] bit NULL DEFAULT 0,
     [UseOrderWorkflow] bit NULL DEFAULT 0,
     [UseOrderWorkOrder] bit NULL DEFAULT 0,
     [UseProjects] bit NULL DEFAULT 0,
     [UseSilaWorkspace] bit NULL DEFAULT 0,
     [UseSubLedger] bit NULL DEFAULT 0,
+    [UseVelratoWorkspace] bit NULL DEFAULT 0,
     [VelratoAiDocumentMode] bigint NULL DEFAULT 0,
+    [VelratoClassicShell] bit NULL DEFAULT 0,
     [VerNumber] nvarchar(250) NULL,
+    [WahadatAsasAltahmel] int NULL DEFAULT 0,
     [WhatsAppLastMelsavelMessage] nvarchar(max) NULL,
+    [WorkHouer] decimal(18,3) NULL DEFAULT 0,
     [YearStartDate] datetime NULL
 )
 GO
@@ -3009,6 +3086,7 @@ CREATE TABLE [dbo].[TblProjectItem] (
 GO
 
 CREATE TABLE [dbo].[TblPurchaseVariance] (
+    [VarianceID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AcceptedAt] datetime NULL,
     [AcceptedBy] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
@@ -3034,7 +3112,6 @@ CREATE TABLE [dbo].[TblPurchaseVariance] (
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [TolerancePercent] decimal(18,3) NULL DEFAULT 0,
-    [VarianceID] bigint NULL DEFAULT 0,
     [VarianceKind] bigint NULL DEFAULT 0,
     [WithinTolerance] decimal(18,3) NULL DEFAULT 0
 )
@@ -3167,6 +3244,7 @@ CREATE TABLE [dbo].[TblRfqQuote] (
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
+    [ID] bigint NULL DEFAULT 0,
     [LeadDays] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [PaymentTerms] nvarchar(250) NULL,
@@ -3267,6 +3345,7 @@ CREATE TABLE [dbo].[TblSecurity] (
     [AllowFatoraAjel] bit NULL DEFAULT 0,
     [AllowFatoraNaqdy] bit NULL DEFAULT 0,
     [AllowFinancialTxnApprove] bit NULL DEFAULT 0,
+    [AllowFiscalYearRollover] bit NULL DEFAULT 0,
     [AllowFiscalYearZeroOnly] bit NULL DEFAULT 0,
     [AllowLockDocument] bit NULL DEFAULT 0,
     [AllowOrderApproveLarge] bit NULL DEFAULT 0,
@@ -3278,22 +3357,31 @@ CREATE TABLE [dbo].[TblSecurity] (
     [AllowPermitFromOrder] bit NULL DEFAULT 0,
     [AllowPermitOverdeliver] bit NULL DEFAULT 0,
     [AllowPermitPrices] bit NULL DEFAULT 0,
+    [AllowPostPriorYearAdjustment] bit NULL DEFAULT 0,
     [AllowPrepareFinancialStatements] bit NULL DEFAULT 0,
     [AllowPrintFatora] bit NULL DEFAULT 0,
     [AllowPrintTalabya] bit NULL DEFAULT 0,
     [AllowPurchaseVarianceAccept] bit NULL DEFAULT 0,
+    [AllowReopenFiscalYear] bit NULL DEFAULT 0,
     [AllowSameDatabaseClose] bit NULL DEFAULT 0,
+    [AllowSkipTreeNature] bit NULL DEFAULT 0,
+    [AllowSplitSubPack] bit NULL DEFAULT 0,
+    [AllowTelegramFreeSql] bit NULL DEFAULT 0,
     [AllowWebSyncManage] bit NULL DEFAULT 0,
     [BarAccountTransactions] bit NULL DEFAULT 0,
     [BarAllowConfirmGarmetraAmal] bit NULL DEFAULT 0,
+    [BarArchiveCenter] bit NULL DEFAULT 0,
+    [BarBackups] bit NULL DEFAULT 0,
     [BarBank] bit NULL DEFAULT 0,
     [BarBioTime] bit NULL DEFAULT 0,
     [BarBranch] bit NULL DEFAULT 0,
     [BarBranchReports] bit NULL DEFAULT 0,
     [BarChangeDocumentClassification] bit NULL DEFAULT 0,
     [BarConfidentialDocuments] bit NULL DEFAULT 0,
+    [BarCRM] bit NULL DEFAULT 0,
     [BarCurrencyEsalPay] bit NULL DEFAULT 0,
     [BarCurrencyEsalShra] bit NULL DEFAULT 0,
+    [BarCurrencySarf] bit NULL DEFAULT 0,
     [BarCustomer] bit NULL DEFAULT 0,
     [BarCustomerGroup] bit NULL DEFAULT 0,
     [BarEmployee] bit NULL DEFAULT 0,
@@ -3301,6 +3389,7 @@ CREATE TABLE [dbo].[TblSecurity] (
     [BarEsalQabd] bit NULL DEFAULT 0,
     [BarEsalSarf] bit NULL DEFAULT 0,
     [BarEsalTahweel] bit NULL DEFAULT 0,
+    [BarFatoraAndHajez] bit NULL DEFAULT 0,
     [BarFatoraEntaj] bit NULL DEFAULT 0,
     [BarFatoraEstelam] bit NULL DEFAULT 0,
     [BarFatoraFirst] bit NULL DEFAULT 0,
@@ -3319,17 +3408,54 @@ CREATE TABLE [dbo].[TblSecurity] (
     [BarFinalReport] bit NULL DEFAULT 0,
     [BarFinancialStatements] bit NULL DEFAULT 0,
     [BarFinancialTxn] bit NULL DEFAULT 0,
+    [BarFixedAssetCard] bit NULL DEFAULT 0,
+    [BarFixedAssetCenter] bit NULL DEFAULT 0,
+    [BarFixedAssetDepreciation] bit NULL DEFAULT 0,
+    [BarFixedAssetDisposal] bit NULL DEFAULT 0,
+    [BarFixedAssetInventoryTransfer] bit NULL DEFAULT 0,
+    [BarFixedAssetMovement] bit NULL DEFAULT 0,
+    [BarFixedAssetMovementDelete] bit NULL DEFAULT 0,
+    [BarFixedAssetReports] bit NULL DEFAULT 0,
+    [BarFixedAssetTypes] bit NULL DEFAULT 0,
     [BarGarmetraAmal] bit NULL DEFAULT 0,
     [BarGarmetraAmalHaraka] bit NULL DEFAULT 0,
     [BarHospitalAdmissionBoard] bit NULL DEFAULT 0,
     [BarHospitalAmalya] bit NULL DEFAULT 0,
+    [BarHospitalAmalyaHaraka] bit NULL DEFAULT 0,
+    [BarHospitalCompany] bit NULL DEFAULT 0,
+    [BarHospitalCompanyHaraka] bit NULL DEFAULT 0,
+    [BarHospitalCompanyNisba] bit NULL DEFAULT 0,
+    [BarHospitalDoctor] bit NULL DEFAULT 0,
+    [BarHospitalDoctorCard] bit NULL DEFAULT 0,
+    [BarHospitalDoctorEiada] bit NULL DEFAULT 0,
+    [BarHospitalDoctorHaraka] bit NULL DEFAULT 0,
+    [BarHospitalDoctorItemNisba] bit NULL DEFAULT 0,
+    [BarHospitalDoctorNisba] bit NULL DEFAULT 0,
+    [BarHospitalDoctorReport] bit NULL DEFAULT 0,
+    [BarHospitalEiada] bit NULL DEFAULT 0,
+    [BarHospitalEiadaHaraka] bit NULL DEFAULT 0,
+    [BarHospitalEsalSick] bit NULL DEFAULT 0,
+    [BarHospitalEsteqbalHaraka] bit NULL DEFAULT 0,
+    [BarHospitalFileEnter] bit NULL DEFAULT 0,
+    [BarHospitalItem] bit NULL DEFAULT 0,
+    [BarHospitalKhedma] bit NULL DEFAULT 0,
+    [BarHospitalKhedmaHaraka] bit NULL DEFAULT 0,
+    [BarHospitalLabDevice] bit NULL DEFAULT 0,
+    [BarHospitalLabNormal] bit NULL DEFAULT 0,
+    [BarHospitalLabResult] bit NULL DEFAULT 0,
     [BarHospitalNursing] bit NULL DEFAULT 0,
+    [BarHospitalOperationSchedule] bit NULL DEFAULT 0,
+    [BarHospitalOperationScheduleEdit] bit NULL DEFAULT 0,
+    [BarHospitalPriceNisba] bit NULL DEFAULT 0,
+    [BarHospitalRooms] bit NULL DEFAULT 0,
+    [BarHospitalSick] bit NULL DEFAULT 0,
+    [BarHospitalTreeHaraka] bit NULL DEFAULT 0,
     [BarInfo] bit NULL DEFAULT 0,
     [BarItem] bit NULL DEFAULT 0,
     [BarItemHaraka] bit NULL DEFAULT 0,
     [BarItemJard] bit NULL DEFAULT 0,
     [BarItemJardMemo] bit NULL DEFAULT 0,
-    [BarItemJardValueCorrection] int NULL DEFAULT 0,
+    [BarItemJardValueCorrection] bit NULL DEFAULT 0,
     [BarItemMelsavel] bit NULL DEFAULT 0,
     [BarKhazena] bit NULL DEFAULT 0,
     [BarMakhzonHaraka] bit NULL DEFAULT 0,
@@ -3340,6 +3466,7 @@ CREATE TABLE [dbo].[TblSecurity] (
     [BarOtherDaen] bit NULL DEFAULT 0,
     [BarOtherMaden] bit NULL DEFAULT 0,
     [BarParty] bit NULL DEFAULT 0,
+    [BarPayrollRun] bit NULL DEFAULT 0,
     [BarProject] bit NULL DEFAULT 0,
     [BarProjectAllocation] bit NULL DEFAULT 0,
     [BarProjectHaraka] bit NULL DEFAULT 0,
@@ -3352,15 +3479,18 @@ CREATE TABLE [dbo].[TblSecurity] (
     [BarRoom] bit NULL DEFAULT 0,
     [BarRoomHaraka] bit NULL DEFAULT 0,
     [BarSecurity] bit NULL DEFAULT 0,
+    [BarSendSMS] bit NULL DEFAULT 0,
     [BarSetting] bit NULL DEFAULT 0,
     [BarSheet] bit NULL DEFAULT 0,
-    [BarShiftAnalysis] int NULL DEFAULT 0,
-    [BarShiftArchive] int NULL DEFAULT 0,
-    [BarShiftClose] int NULL DEFAULT 0,
-    [BarShiftJoin] int NULL DEFAULT 0,
-    [BarShiftOpen] int NULL DEFAULT 0,
-    [BarShiftUsers] int NULL DEFAULT 0,
+    [BarShiftAnalysis] bit NULL DEFAULT 0,
+    [BarShiftArchive] bit NULL DEFAULT 0,
+    [BarShiftClose] bit NULL DEFAULT 0,
+    [BarShiftJoin] bit NULL DEFAULT 0,
+    [BarShiftOpen] bit NULL DEFAULT 0,
+    [BarShiftUnlock] bit NULL DEFAULT 0,
+    [BarShiftUsers] bit NULL DEFAULT 0,
     [BarSilaAi] bit NULL DEFAULT 0,
+    [BarSilaTelegramBot] bit NULL DEFAULT 0,
     [BarSubLedger] bit NULL DEFAULT 0,
     [BarSubLedgerParties] bit NULL DEFAULT 0,
     [BarSubLedgerSetup] bit NULL DEFAULT 0,
@@ -3386,31 +3516,82 @@ CREATE TABLE [dbo].[TblSecurity] (
     [BarWhatsApp] bit NULL DEFAULT 0,
     [CanFatoraPayDon] bit NULL DEFAULT 0,
     [CanFatoraShraDon] bit NULL DEFAULT 0,
-    [ChangeBranch] nvarchar(250) NULL,
-    [ChangeProject] nvarchar(250) NULL,
-    [ChangeSarPay] decimal(18,3) NULL DEFAULT 0,
-    [ChangeStore] bigint NULL DEFAULT 0,
-    [ChangeTreeCost] decimal(18,3) NULL DEFAULT 0,
+    [ChangeBranch] bit NULL DEFAULT 0,
+    [ChangeProject] bit NULL DEFAULT 0,
+    [ChangeSarPay] bit NULL DEFAULT 0,
+    [ChangeStore] bit NULL DEFAULT 0,
+    [ChangeTreeCost] bit NULL DEFAULT 0,
+    [ChArchiveAddendum] bit NULL DEFAULT 0,
+    [ChArchiveComment] bit NULL DEFAULT 0,
+    [ChArchiveEdit] bit NULL DEFAULT 0,
+    [ChArchiveGeneralManage] bit NULL DEFAULT 0,
+    [ChArchiveModerate] bit NULL DEFAULT 0,
+    [ChDeleteFat] bit NULL DEFAULT 0,
     [ChDeleteHaraka] bit NULL DEFAULT 0,
+    [ChDeleteSick] bit NULL DEFAULT 0,
+    [ChEditAlamalyat] bit NULL DEFAULT 0,
+    [ChEditFat] bit NULL DEFAULT 0,
     [ChEditHaraka] bit NULL DEFAULT 0,
+    [ChEditSick] bit NULL DEFAULT 0,
+    [ChPrintComEsal] bit NULL DEFAULT 0,
     [ChRemoveFatoraItem] bit NULL DEFAULT 0,
+    [ChStoreImages] bit NULL DEFAULT 0,
+    [ChStoreOrders] bit NULL DEFAULT 0,
+    [ChStorePrices] bit NULL DEFAULT 0,
+    [ChStorePublish] bit NULL DEFAULT 0,
+    [ChStoreSettings] bit NULL DEFAULT 0,
     [CurrAlkhasmNisba] nvarchar(250) NULL,
-    [FatoraType] bigint NULL DEFAULT 0,
+    [FatoraType] int NULL DEFAULT 0,
     [GroupName] nvarchar(250) NULL,
     [HideFatoraDetails] bit NULL DEFAULT 0,
-    [IDENTITY_INSERT] nvarchar(250) NULL,
     [PermissionInstanceID] uniqueidentifier NULL,
+    [RibbonPage_GarmetraAmal] bit NULL DEFAULT 0,
     [RibbonPageAlEsalat] bit NULL DEFAULT 0,
     [RibbonPageAlmakhzon] bit NULL DEFAULT 0,
     [RibbonPageCards] bit NULL DEFAULT 0,
     [RibbonPageFatora] bit NULL DEFAULT 0,
+    [RibbonPageFixedAssets] bit NULL DEFAULT 0,
     [RibbonPageGarmetraAmal] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Curr] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Customer] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Esal] bit NULL DEFAULT 0,
+    [RibbonPageGroup_EsalReports] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Factory] bit NULL DEFAULT 0,
+    [RibbonPageGroup_FixedAssetCards] bit NULL DEFAULT 0,
+    [RibbonPageGroup_FixedAssetOperations] bit NULL DEFAULT 0,
+    [RibbonPageGroup_FixedAssetReports] bit NULL DEFAULT 0,
+    [RibbonPageGroup_GarmetraAmal] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Hajez] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Haraka] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Hesabat] bit NULL DEFAULT 0,
+    [RibbonPageGroup_HesabatReport] bit NULL DEFAULT 0,
+    [RibbonPageGroup_HosbitalCards] bit NULL DEFAULT 0,
     [RibbonPageGroup_HospitalClinics] bit NULL DEFAULT 0,
     [RibbonPageGroup_HospitalClinicsReport] bit NULL DEFAULT 0,
     [RibbonPageGroup_HospitalInpatient] bit NULL DEFAULT 0,
     [RibbonPageGroup_HospitalInpatientReport] bit NULL DEFAULT 0,
+    [RibbonPageGroup_HospitalReport] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Makhzon] bit NULL DEFAULT 0,
+    [RibbonPageGroup_MakhzonFatora] bit NULL DEFAULT 0,
+    [RibbonPageGroup_MakhzonReports] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Pay] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Payroll] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Rooms] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Security] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Setting] bit NULL DEFAULT 0,
+    [RibbonPageGroup_ShiftAccounting] bit NULL DEFAULT 0,
+    [RibbonPageGroup_ShiftSetting] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Shra] bit NULL DEFAULT 0,
+    [RibbonPageGroup_TreeCards] bit NULL DEFAULT 0,
+    [RibbonPageGroup_Welvezo] bit NULL DEFAULT 0,
+    [RibbonPageGroup_ٍStore] bit NULL DEFAULT 0,
     [RibbonPageHesaba] bit NULL DEFAULT 0,
+    [RibbonPageHesabat] bit NULL DEFAULT 0,
+    [RibbonPageHospitalCard] bit NULL DEFAULT 0,
+    [RibbonPageHospitalHaraka] bit NULL DEFAULT 0,
+    [RibbonPagePayroll] bit NULL DEFAULT 0,
     [RibbonPageRoom] bit NULL DEFAULT 0,
+    [RibbonPageSecurity] bit NULL DEFAULT 0,
     [RibbonPageSetting] bit NULL DEFAULT 0,
     [ShowAllBranches] bit NULL DEFAULT 0,
     [ShowAllDocument] bit NULL DEFAULT 0,
@@ -3418,14 +3599,17 @@ CREATE TABLE [dbo].[TblSecurity] (
     [ShowHideProject] bit NULL DEFAULT 0,
     [ShowHideTree] bit NULL DEFAULT 0,
     [ShowHideTreeCost] bit NULL DEFAULT 0,
+    [ShowMarbleTechnicianWages] bit NULL DEFAULT 0,
     [ShowSarPay] bit NULL DEFAULT 0,
     [ShowUserShortCutButton] bit NULL DEFAULT 0,
     [SkipFatoraGarmetra] bit NULL DEFAULT 0,
     [SkipMaxMelsavel] bit NULL DEFAULT 0,
     [SkipProjectBudget] bit NULL DEFAULT 0,
-    [SubLedgerPickMode] bigint NULL DEFAULT 0,
-    [UserSarType] bigint NULL DEFAULT 0,
-    [UserSkipItemMelsavel] bigint NULL DEFAULT 0
+    [SkipSerialNo] bit NULL DEFAULT 0,
+    [SubLedgerPickMode] int NULL DEFAULT 0,
+    [SwitchWorkBranch] bit NULL DEFAULT 0,
+    [UserSarType] int NULL DEFAULT 0,
+    [UserSkipItemMelsavel] bit NULL DEFAULT 0
 )
 GO
 
@@ -3468,6 +3652,7 @@ CREATE TABLE [dbo].[TblSheet] (
     [FatoraSarType] bigint NULL DEFAULT 0,
     [FatoraStoreID] bigint NULL DEFAULT 0,
     [FatoraTreeCostID] bigint NULL DEFAULT 0,
+    [ID] bigint NULL DEFAULT 0,
     [IsMainBranch] bit NULL DEFAULT 0,
     [KhazenaID] bigint NULL DEFAULT 0,
     [KmiaPay] nvarchar(250) NULL,
@@ -3649,9 +3834,9 @@ CREATE TABLE [dbo].[TblStoreItem] (
 GO
 
 CREATE TABLE [dbo].[TblStoreOrderNotice] (
+    [NoticeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ConnectorID] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
-    [NoticeID] bigint NULL DEFAULT 0,
     [OrderID] bigint NULL DEFAULT 0,
     [ReceivedAtUtc] datetime NULL,
     [RequestID] uniqueidentifier NULL,
@@ -3790,6 +3975,7 @@ CREATE TABLE [dbo].[TblTelegramBotUser] (
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
+    [Status] nvarchar(250) NULL,
     [TelegramUserId] bigint NULL DEFAULT 0,
     [UserNo] bigint NULL DEFAULT 0
 )
@@ -3811,6 +3997,7 @@ CREATE TABLE [dbo].[TblTelegramConversation] (
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [StartedAt] datetime NULL,
+    [Status] nvarchar(250) NULL,
     [SummaryUpToMessageID] bigint NULL DEFAULT 0,
     [TelegramUserId] bigint NULL DEFAULT 0,
     [TurnCount] bigint NULL DEFAULT 0,
@@ -3974,7 +4161,6 @@ GO
 CREATE TABLE [dbo].[TblTreeMelsavel] (
     [AvgCurrSarf] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
-    [REPEATABLEREAD] nvarchar(250) NULL,
     [TreeCostID] bigint NULL DEFAULT 0,
     [TreeCurrMelsavel] nvarchar(250) NULL,
     [TreeID] bigint NULL DEFAULT 0
@@ -3983,14 +4169,6 @@ GO
 
 CREATE TABLE [dbo].[TblTreeStatic] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AjezFaied] nvarchar(250) NULL,
-    [CardMasrof] nvarchar(250) NULL,
-    [EradCard] nvarchar(250) NULL,
-    [EradKhazena] nvarchar(250) NULL,
-    [Khasara] nvarchar(250) NULL,
-    [Loss] nvarchar(250) NULL,
-    [Profit] nvarchar(250) NULL,
-    [Rebah] nvarchar(250) NULL,
     [TreeID_AjezFaied] bigint NULL DEFAULT 0,
     [TreeID_AjezFaiedStore] bigint NULL DEFAULT 0,
     [TreeID_AlamalCost] bigint NULL DEFAULT 0,
@@ -4012,8 +4190,12 @@ CREATE TABLE [dbo].[TblTreeStatic] (
     [TreeID_Employee] bigint NULL DEFAULT 0,
     [TreeID_EradCard] bigint NULL DEFAULT 0,
     [TreeID_EradKhazena] bigint NULL DEFAULT 0,
+    [TreeID_HospitalCompany] bigint NULL DEFAULT 0,
+    [TreeID_HospitalDoctor] bigint NULL DEFAULT 0,
     [TreeID_HospitalDoctorNisba] bigint NULL DEFAULT 0,
     [TreeID_HospitalEiada] bigint NULL DEFAULT 0,
+    [TreeID_HospitalOutsideEiada] bigint NULL DEFAULT 0,
+    [TreeID_HospitalVisa] bigint NULL DEFAULT 0,
     [TreeID_Khazena] bigint NULL DEFAULT 0,
     [TreeID_Makhzon] bigint NULL DEFAULT 0,
     [TreeID_MakhzonFirst] bigint NULL DEFAULT 0,
@@ -4035,6 +4217,7 @@ CREATE TABLE [dbo].[TblTreeStatic] (
 GO
 
 CREATE TABLE [dbo].[TblUnity] (
+    [UnitID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Aladad] nvarchar(250) NULL,
     [DocumentDateTaslem] nvarchar(250) NULL,
     [DocumentNo] nvarchar(200) NULL,
@@ -4048,7 +4231,6 @@ CREATE TABLE [dbo].[TblUnity] (
     [QaidID] bigint NULL DEFAULT 0,
     [UnitCount] bigint NULL DEFAULT 0,
     [UnitDefult] bigint NULL DEFAULT 0,
-    [UnitID] bigint NULL DEFAULT 0,
     [UnitKmia] decimal(18,3) NULL DEFAULT 0,
     [UnitName] nvarchar(max) NULL,
     [UnitSar] decimal(18,3) NULL DEFAULT 0
@@ -4057,13 +4239,16 @@ GO
 
 CREATE TABLE [dbo].[TblUser] (
     [UserNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AlkhasmNisba] nvarchar(250) NULL,
+    [AlkhasmType] int NULL DEFAULT 0,
     [Allowed] bit NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CardKhazenaID] bigint NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
-    [EndSession] bigint NULL DEFAULT 0,
+    [EndSession] int NULL DEFAULT 0,
     [GroupNo] bigint NULL DEFAULT 0,
     [HomeBranchID] bigint NULL DEFAULT 0,
+    [IsDoctor] bit NULL DEFAULT 0,
     [IsShiftEmployee] int NULL DEFAULT 0,
     [KhazenaID] bigint NULL DEFAULT 0,
     [MaxDiscountPercent] decimal(18,3) NULL DEFAULT 0,
@@ -4092,6 +4277,7 @@ CREATE TABLE [dbo].[TblUserActiveSession] (
     [SaveTime] time(0) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [SessionID] bigint NULL DEFAULT 0,
+    [Source] nvarchar(250) NULL,
     [StartedUtc] datetime NULL,
     [UserNo] bigint NULL DEFAULT 0
 )
@@ -4168,6 +4354,7 @@ CREATE TABLE [dbo].[TblVelratoBranchOutbox] (
 GO
 
 CREATE TABLE [dbo].[TblVelratoBranchSeedState] (
+    [Id] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [LoginName] nvarchar(250) NULL,
     [RegistryDatabase] nvarchar(128) NULL,
     [RollbackBackupPath] nvarchar(250) NULL,
@@ -4266,6 +4453,7 @@ CREATE TABLE [dbo].[TblVelratoServiceJobKind] (
 GO
 
 CREATE TABLE [dbo].[TblVelratoServiceJobWorker] (
+    [Id] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
@@ -4343,34 +4531,35 @@ CREATE TABLE [dbo].[TblWhatsAppBatch] (
     [PauseMaxSeconds] bigint NULL DEFAULT 0,
     [PauseMinSeconds] bigint NULL DEFAULT 0,
     [PauseRequested] bigint NULL DEFAULT 0,
-    [READCOMMITTED] nvarchar(250) NULL,
     [RetryDefiniteFailures] nvarchar(250) NULL,
-    [RowVersion] nvarchar(250) NULL,
+    [RowVersion] rowversion NOT NULL,
     [StartedUtc] datetime NULL,
+    [Status] nvarchar(250) NULL,
     [ValidateNumbers] nvarchar(250) NULL
 )
 GO
 
 CREATE TABLE [dbo].[TblWhatsAppConsent] (
+    [ConsentId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AccountId] bigint NULL DEFAULT 0,
-    [ConsentId] bigint NULL DEFAULT 0,
     [ConsentStatus] nvarchar(250) NULL,
     [CreatedAtUtc] datetime NULL,
     [CreatedByUser] nvarchar(250) NULL,
     [Evidence] nvarchar(250) NULL,
     [EvidenceAtUtc] datetime NULL,
     [RecipientE164] nvarchar(250) NULL,
-    [RowVersion] nvarchar(250) NULL,
+    [RowVersion] rowversion NOT NULL,
+    [Source] nvarchar(250) NULL,
     [UpdatedAtUtc] datetime NULL,
     [UpdatedByUser] nvarchar(250) NULL
 )
 GO
 
 CREATE TABLE [dbo].[TblWhatsAppDeviceConfig] (
+    [DeviceConfigId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ConnectedNumber] bigint NULL DEFAULT 0,
     [CreatedAtUtc] datetime NULL,
     [CreatedByUser] nvarchar(250) NULL,
-    [DeviceConfigId] bigint NULL DEFAULT 0,
     [DeviceFingerprint] nvarchar(250) NULL,
     [DeviceMode] bigint NULL DEFAULT 0,
     [DispatcherFingerprint] nvarchar(250) NULL,
@@ -4378,7 +4567,7 @@ CREATE TABLE [dbo].[TblWhatsAppDeviceConfig] (
     [OriginalFingerprint] nvarchar(250) NULL,
     [PendingLocalCleanupSessionId] bigint NULL DEFAULT 0,
     [PendingRemoteCleanupSessionId] bigint NULL DEFAULT 0,
-    [RowVersion] nvarchar(250) NULL,
+    [RowVersion] rowversion NOT NULL,
     [SessionId] bigint NULL DEFAULT 0,
     [SessionStatus] nvarchar(250) NULL,
     [UpdatedAtUtc] datetime NULL,
@@ -4399,6 +4588,7 @@ CREATE TABLE [dbo].[TblWhatsAppMediaBlob] (
     [SafeFileName] nvarchar(250) NULL,
     [Sha256] nvarchar(250) NULL,
     [SizeBytes] bigint NULL DEFAULT 0,
+    [Status] nvarchar(250) NULL,
     [TemporaryBytes] varbinary(max) NULL
 )
 GO
@@ -4439,7 +4629,7 @@ CREATE TABLE [dbo].[TblWhatsAppOutbox] (
 GO
 
 CREATE TABLE [dbo].[TblWhatsAppOutboxAttachment] (
-    [AttachmentId] bigint NULL DEFAULT 0,
+    [AttachmentId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AttachmentKind] bigint NULL DEFAULT 0,
     [MediaBlobId] bigint NULL DEFAULT 0,
     [MimeType] bigint NULL DEFAULT 0,
@@ -4454,11 +4644,11 @@ CREATE TABLE [dbo].[TblWhatsAppOutboxAttachment] (
 GO
 
 CREATE TABLE [dbo].[TblWhatsAppOutboxEvent] (
+    [EventId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AttemptNo] bigint NULL DEFAULT 0,
     [CreatedUtc] datetime2 NULL,
     [DeviceFingerprint] nvarchar(250) NULL,
     [DiagnosticCode] nvarchar(250) NULL,
-    [EventId] bigint NULL DEFAULT 0,
     [NextStatus] nvarchar(250) NULL,
     [OutboxId] bigint NULL DEFAULT 0,
     [PreviousStatus] nvarchar(250) NULL,
@@ -4468,6 +4658,7 @@ CREATE TABLE [dbo].[TblWhatsAppOutboxEvent] (
 GO
 
 CREATE TABLE [dbo].[TblWhatsAppTemplate] (
+    [TemplateId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [CreatedByUser] nvarchar(250) NULL,
     [IsActive] bit NULL DEFAULT 0,
     [TemplateBody] nvarchar(max) NULL,
@@ -4689,4 +4880,73 @@ SELECT t.TreeID, t.TreeParentID, t.TreeNum, t.TreeNumDoted, t.TreeName, t.TreeTy
     MAX(CASE WHEN c.AncestorLevel = 9 THEN c.AncestorName END) AS TreeName_10
 FROM dbo.TblTree t JOIN Chain c ON c.LeafID = t.TreeID
 GROUP BY t.TreeID, t.TreeParentID, t.TreeNum, t.TreeNumDoted, t.TreeName, t.TreeType, t.TreeLevel, t.TreeGroup, t.HideTree, t.Del
+GO
+
+-- ViewFatora: one row per invoice line with its invoice, item and account.
+CREATE VIEW [dbo].[ViewFatora] AS
+SELECT f.FatoraID, f.DocumentType, f.DocumentNo, f.DocumentDate, f.SheetID, f.TreeID, t.TreeName, f.StoreID, f.CurrID, f.BranchID,
+    f.TreeCostID, f.FatoraTotal, f.FatoraAlkhasm, f.FatoraAlsafy, f.FatoraAlmadfo, f.FatoraAlbaqy, f.Del, f.DocumentWait, f.SaveUser,
+    h.IDNumber AS LineID, h.ItemID, ISNULL(h.ItemName, i.ItemName) AS ItemName, h.UnitID, h.Kmia AS Quantity, h.Sar AS Price,
+    ISNULL(h.Kmia, 0) * ISNULL(h.Sar, 0) AS Total
+FROM dbo.TblFatoraHaraka h
+JOIN dbo.TblFatora f ON f.FatoraID = h.FatoraID AND f.DocumentType = h.DocumentType
+LEFT JOIN dbo.TblItem i ON i.ItemID = h.ItemID
+LEFT JOIN dbo.TblTree t ON t.TreeID = f.TreeID
+GO
+
+-- ViewAccountCardMembership: each account with the third-level card it belongs to, following the card parent that
+-- overrides the tree parent (CardParentOverrideID) where one is set; IsCardLeaf marks accounts with no children.
+CREATE VIEW [dbo].[ViewAccountCardMembership] AS
+WITH Chain AS (
+    SELECT t.TreeID AS LeafID, t.TreeID AS AncestorID, COALESCE(t.CardParentOverrideID, t.TreeParentID) AS NextID, t.TreeLevel AS AncestorLevel, 0 AS Steps
+    FROM dbo.TblTree t
+    UNION ALL
+    SELECT c.LeafID, p.TreeID, COALESCE(p.CardParentOverrideID, p.TreeParentID), p.TreeLevel, c.Steps + 1
+    FROM Chain c JOIN dbo.TblTree p ON p.TreeID = c.NextID
+    WHERE c.NextID <> 0 AND c.NextID <> c.AncestorID AND c.Steps < 12
+)
+SELECT c.LeafID AS TreeID, c.AncestorID AS CardThirdLevelID,
+    CASE WHEN EXISTS (SELECT 1 FROM dbo.TblTree ch WHERE COALESCE(ch.CardParentOverrideID, ch.TreeParentID) = c.LeafID) THEN 0 ELSE 1 END AS IsCardLeaf
+FROM Chain c
+WHERE c.AncestorLevel = 2
+GO
+
+-- vw_AdmissionNo: each admission with its patient's account; TreeNameText is "TreeNum-TreeName".
+CREATE VIEW [dbo].[vw_AdmissionNo] AS
+SELECT e.EnterNo, e.SickNo, s.SickName, s.TreeID,
+    ISNULL((SELECT CONVERT(nvarchar(20), t.TreeNum) + N'-' + t.TreeName FROM dbo.TblTree t WHERE t.TreeID = s.TreeID), N'') AS TreeNameText,
+    e.EnterDate, e.EiadaNo, e.DocNo
+FROM dbo.TblEwa e
+JOIN dbo.TblSick s ON s.SickNo = e.SickNo
+WHERE ISNULL(e.Del, 0) <> 1
+GO
+
+-- sp_GetWaitUsingDrugsByAdmissionNo: the prescribed medicines of an admission that no live invoice has dispensed yet.
+CREATE PROCEDURE [dbo].[sp_GetWaitUsingDrugsByAdmissionNo]
+    @EnterNo bigint
+AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT v.PrescriptionID, v.PresLineKey, v.PresItemID,
+        ISNULL(it.ItemName, ISNULL(v.MedicationName, N'')) AS ItemName,
+        ISNULL(it.ItemName, ISNULL(v.MedicationName, N'')) AS EwaaItemName,
+        ISNULL(v.PresQuantity, 0) AS PresQuantity,
+        ISNULL(v.PresQuantity, 0) AS EwaaQty,
+        LTRIM(RTRIM(ISNULL(v.Dose, N'') + N' ' + ISNULL(v.Frquency, N''))) AS EwaaDose,
+        v.PrescriptionID AS EwaaPresNo,
+        CONVERT(nvarchar(10), p.SaveDate, 23) AS EwaaPresDate,
+        it.DefultItemBarcode
+    FROM dbo.TblMedicalPrescription p
+    JOIN dbo.TblPresVisit v ON v.PrescriptionID = p.PrescriptionID
+    LEFT JOIN dbo.TblItem it ON it.ItemID = v.PresItemID
+    WHERE p.EnterNo = @EnterNo
+        AND ISNULL(p.Del, 0) <> 1 AND ISNULL(v.Del, 0) = 0
+        AND ISNULL(v.PresItemID, 0) > 0
+        AND v.PresLineKey IS NOT NULL
+        AND NOT EXISTS (SELECT 1 FROM dbo.TblMedicalPrescriptionDispense d
+                        JOIN dbo.TblFatora f ON f.FatoraID = d.FatoraID AND f.DocumentType = d.DocumentType
+                        WHERE d.PrescriptionID = v.PrescriptionID AND d.PresLineKey = v.PresLineKey
+                            AND ISNULL(d.Del, 0) <> 1 AND ISNULL(f.Del, 0) <> 1)
+    ORDER BY p.PrescriptionID DESC, v.IDNumber;
+END
 GO
