@@ -1,0 +1,51 @@
+Imports System.Configuration
+Imports System.Windows.Forms
+Imports TelvaBex
+
+' A new company made by the wizard's own Finish on the SQL Server stand-in (stubs/SqlServer, 127.0.0.1, login sa),
+' then read back by the sign-in's settings reads.
+Public Class CompanyTemplateTests
+
+    Private Shared Function Find(Of T As Control)(form As Form, name As String) As T
+        Return CType(form.Controls.Find(name, True).Single(), T)
+    End Function
+
+    ' The program's module (TelvaBexModule) is Friend: its session members are reached by name.
+    Private Shared ReadOnly Session As Type = GetType(FrmLogin).Assembly.GetType("TelvaBex.TelvaBexModule", True)
+    Private Shared Function Member(name As String) As Object
+        Dim field = Session.GetField(name)
+        Return If(field IsNot Nothing, field.GetValue(Nothing), Session.GetProperty(name).GetValue(Nothing))
+    End Function
+
+    <Fact>
+    Public Sub NewCompanyIsBuiltFromTheTemplateAndTheSignInReadsItsSettings()
+        Dim settings = CType(GetType(FrmNewCompany).Assembly.GetType("TelvaBex.My.MySettings", True).GetProperty("Default").GetValue(Nothing), ApplicationSettingsBase)
+        settings("server_name") = "127.0.0.1" : settings("name_sa") = "sa" : settings("pas_sa") = "Telva.Local1" : settings("Company_db") = "A_TelvaBex"
+        settings("serverCn") = "Data Source=127.0.0.1;Initial Catalog=master;User ID=sa;Password=Telva.Local1"
+        Dim database = "TplTest" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Using wizard As New FrmNewCompany()
+            Noting(wizard, AddressOf wizard.Show)
+            Find(Of Control)(wizard, "TXT_NAME").Text = "Template test"
+            Find(Of Control)(wizard, "TXT_DATABASE").Text = database
+            Find(Of DevExpress.XtraEditors.ComboBoxEdit)(wizard, "SystemType").SelectedIndex = 0
+            Find(Of Button)(wizard, "NextButton").PerformClick()
+            Dim opened = Noting(wizard, Sub() Find(Of Button)(wizard, "FinishButton").PerformClick())
+            Assert.False(wizard.Visible, Find(Of Control)(wizard, "StatusLabel").Text & " | " & String.Join(" | ", opened))
+        End Using
+
+        Dim data = CType(Member("OBJ"), SilaDataAccess)
+        If data.SQLconn.State <> ConnectionState.Closed Then data.SQLconn.Close()
+        data.LocalConnection("127.0.0.1", database, "sa", "Telva.Local1", False)
+        Assert.Equal(ConnectionState.Open, data.SQLconn.State)
+        Using login As New FrmLogin()
+            Find(Of Control)(login, "UserNo").Text = "1"
+            Session.GetProperty("User").SetValue(Nothing, "1")
+            login.User_Setting()
+            login.Prog_Setting()
+            login.Tree_Setting()
+        End Using
+        Assert.Equal(CStr(Member("TelvaBexVersion")), CStr(CType(Member("ProgDr"), DataRow)("VerNumber")))
+        Assert.True(CBool(CType(Member("UserDr"), DataRow)("BarSecurity")))
+        Assert.Equal(9L, CLng(CType(Member("TreeDr"), DataRow)("TreeID_Customer")))
+    End Sub
+End Class
