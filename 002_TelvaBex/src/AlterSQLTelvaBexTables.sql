@@ -225,7 +225,6 @@ IF OBJECT_ID(N'dbo.TblBarcode', N'U') IS NULL CREATE TABLE [dbo].[TblBarcode] (
     [Altol] nvarchar(250) NULL,
     [BarcodeSale] bit NULL DEFAULT 0,
     [BarcodeUnitID] bit NULL DEFAULT 0,
-    [Code] nvarchar(250) NULL,
     [ItemBarcode] nvarchar(250) NULL,
     [ItemID] bigint NULL DEFAULT 0,
     [SubPackCode] nvarchar(250) NULL)
@@ -235,7 +234,6 @@ IF COL_LENGTH(N'dbo.TblBarcode', N'Alhozma') IS NULL ALTER TABLE [dbo].[TblBarco
 IF COL_LENGTH(N'dbo.TblBarcode', N'Altol') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Altol] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBarcode', N'BarcodeSale') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [BarcodeSale] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBarcode', N'BarcodeUnitID') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [BarcodeUnitID] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblBarcode', N'Code') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Code] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBarcode', N'ItemBarcode') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [ItemBarcode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBarcode', N'ItemID') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBarcode', N'SubPackCode') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [SubPackCode] nvarchar(250) NULL
@@ -268,9 +266,6 @@ IF OBJECT_ID(N'dbo.TblBranch', N'U') IS NULL CREATE TABLE [dbo].[TblBranch] (
     [HideBranch] bit NULL DEFAULT 0,
     [InterBranchTreeID] bigint NULL DEFAULT 0,
     [IsMainBranch] bit NULL DEFAULT 0,
-    [Name] nvarchar(250) NULL,
-    [Number] bigint NULL DEFAULT 0,
-    [ParentName] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0)
@@ -293,9 +288,6 @@ IF COL_LENGTH(N'dbo.TblBranch', N'EditUser') IS NULL ALTER TABLE [dbo].[TblBranc
 IF COL_LENGTH(N'dbo.TblBranch', N'HideBranch') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [HideBranch] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBranch', N'InterBranchTreeID') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [InterBranchTreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBranch', N'IsMainBranch') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [IsMainBranch] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblBranch', N'Name') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblBranch', N'Number') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [Number] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblBranch', N'ParentName') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [ParentName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBranch', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblBranch', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblBranch', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -732,32 +724,20 @@ IF COL_LENGTH(N'dbo.TblCrmVisit', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmVi
 IF OBJECT_ID(N'dbo.TblCurrency', N'U') IS NULL CREATE TABLE [dbo].[TblCurrency] (
     [CurrID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [CurrCost] decimal(18,3) NULL DEFAULT 0,
-    [Currda] nvarchar(250) NULL,
     [Currency] nvarchar(250) NULL,
-    [Currma] nvarchar(250) NULL,
     [CurrMelsavel] nvarchar(250) NULL,
     [CurrName] nvarchar(250) NULL,
     [CurrNo] bigint NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
-    [MatchScore] nvarchar(250) NULL,
-    [Name] nvarchar(250) NULL,
-    [Number] bigint NULL DEFAULT 0,
-    [ParentName] nvarchar(250) NULL,
     [Sheet_EsalCurrID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblCurrency', N'CurrCost') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [CurrCost] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCurrency', N'Currda') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Currda] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCurrency', N'Currency') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Currency] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCurrency', N'Currma') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Currma] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCurrency', N'CurrMelsavel') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [CurrMelsavel] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCurrency', N'CurrName') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [CurrName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCurrency', N'CurrNo') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [CurrNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCurrency', N'CurrSarf') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [CurrSarf] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCurrency', N'Del') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Del] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCurrency', N'MatchScore') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [MatchScore] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCurrency', N'Name') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCurrency', N'Number') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Number] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCurrency', N'ParentName') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [ParentName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCurrency', N'Sheet_EsalCurrID') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Sheet_EsalCurrID] bigint NULL DEFAULT 0
 
 --[TblCurrencyEsalCharge]
@@ -1016,9 +996,7 @@ IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'ValueType') IS NULL ALTER T
 --[TblDocType]
 IF OBJECT_ID(N'dbo.TblDocType', N'U') IS NULL CREATE TABLE [dbo].[TblDocType] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Del] int NULL DEFAULT 0,
     [DocType] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblDocType', N'Del') IS NULL ALTER TABLE [dbo].[TblDocType] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDocType', N'DocType') IS NULL ALTER TABLE [dbo].[TblDocType] ADD [DocType] bigint NULL DEFAULT 0
 
 --[TblDocumentClassificationSession]
@@ -1202,7 +1180,6 @@ IF OBJECT_ID(N'dbo.TblEsal', N'U') IS NULL CREATE TABLE [dbo].[TblEsal] (
     [EsalPrinted] nvarchar(250) NULL,
     [EsalSarfTypeWelvezoDriver] decimal(18,3) NULL DEFAULT 0,
     [EsalSarfWelvezoDriver] decimal(18,3) NULL DEFAULT 0,
-    [Family] nvarchar(250) NULL,
     [FatoraID] bigint NULL DEFAULT 0,
     [FatoraMasrofID] bigint NULL DEFAULT 0,
     [FatoraType] bigint NULL DEFAULT 0,
@@ -1211,8 +1188,6 @@ IF OBJECT_ID(N'dbo.TblEsal', N'U') IS NULL CREATE TABLE [dbo].[TblEsal] (
     [ItemID] bigint NULL DEFAULT 0,
     [KeyId] bigint NULL DEFAULT 0,
     [OfflineRef] nvarchar(250) NULL,
-    [OldDa] nvarchar(250) NULL,
-    [OldMa] nvarchar(250) NULL,
     [ProjectID] bigint NULL DEFAULT 0,
     [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidID] bigint NULL DEFAULT 0,
@@ -1270,7 +1245,6 @@ IF COL_LENGTH(N'dbo.TblEsal', N'EsalNote') IS NULL ALTER TABLE [dbo].[TblEsal] A
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalPrinted') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalPrinted] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalSarfTypeWelvezoDriver') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalSarfTypeWelvezoDriver] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalSarfWelvezoDriver') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalSarfWelvezoDriver] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblEsal', N'Family') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [Family] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblEsal', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'FatoraMasrofID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [FatoraMasrofID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'FatoraType') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [FatoraType] bigint NULL DEFAULT 0
@@ -1279,8 +1253,6 @@ IF COL_LENGTH(N'dbo.TblEsal', N'IsReEnterQema_ma') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblEsal', N'ItemID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'KeyId') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [KeyId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'OfflineRef') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [OfflineRef] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblEsal', N'OldDa') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [OldDa] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblEsal', N'OldMa') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [OldMa] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblEsal', N'ProjectID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [ProjectID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'ProjectItemID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [ProjectItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'QaidID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [QaidID] bigint NULL DEFAULT 0
@@ -1381,7 +1353,6 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [BillState] bigint NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
-    [BranchKey] nvarchar(250) NULL,
     [CheckInDate] bit NULL DEFAULT 0,
     [CheckOutDate] bit NULL DEFAULT 0,
     [CompanyID] bigint NULL DEFAULT 0,
@@ -1397,8 +1368,6 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
-    [Discount] decimal(18,3) NULL DEFAULT 0,
-    [Docs] nvarchar(250) NULL,
     [DocumentClassification] tinyint NULL DEFAULT 0,
     [DocumentDate] datetime NULL,
     [DocumentDateSadad] nvarchar(250) NULL,
@@ -1415,7 +1384,6 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [EstelamType] bigint NULL DEFAULT 0,
     [ExpectedDate] datetime NULL,
     [ExpenseAllocationMode] bigint NULL DEFAULT 0,
-    [Family] nvarchar(250) NULL,
     [FatoraAlbaqy] nvarchar(250) NULL,
     [FatoraAlkhasm] nvarchar(250) NULL,
     [FatoraAlmadfo] nvarchar(250) NULL,
@@ -1445,21 +1413,17 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [HajezDocumentType] bigint NULL DEFAULT 0,
     [HajezID] bigint NULL DEFAULT 0,
     [HasMarbleDetails] bit NULL DEFAULT 0,
-    [HeaderStoreID] bigint NULL DEFAULT 0,
     [KeyId] bigint NULL DEFAULT 0,
     [ManufacturingBatchVersion] nvarchar(250) NULL,
-    [Net] nvarchar(250) NULL,
     [Note] nvarchar(max) NULL,
     [OfflineRef] nvarchar(250) NULL,
     [OrderClosedBy] nvarchar(250) NULL,
     [OrderPathID] bigint NULL DEFAULT 0,
     [OrderState] bigint NULL DEFAULT 0,
-    [Paid] decimal(18,3) NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
     [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidID] bigint NULL DEFAULT 0,
     [RealCheckOutDate] datetime NULL,
-    [Remaining] nvarchar(250) NULL,
     [RolloverID] bigint NULL DEFAULT 0,
     [RoomID] bigint NULL DEFAULT 0,
     [RoomStatus] nvarchar(250) NULL,
@@ -1467,13 +1431,11 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [SaveTime] time NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [Sheet] nvarchar(250) NULL,
-    [SheetID] bigint NULL DEFAULT 0,
     [ShiftID] bigint NULL DEFAULT 0,
     [ShippingComID] bigint NULL DEFAULT 0,
     [SourcePrescriptionID] bigint NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0,
     [ToStoreID] bigint NULL DEFAULT 0,
-    [Total] decimal(18,3) NULL DEFAULT 0,
     [ToTreeCostID] bigint NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0,
@@ -1481,13 +1443,9 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [TreeID_Card] bigint NULL DEFAULT 0,
     [TreeID_Khazena] bigint NULL DEFAULT 0,
     [TreeID_Mandob] bigint NULL DEFAULT 0,
-    [UserNo] bigint NULL DEFAULT 0,
-    [VarianceAwaiting] nvarchar(250) NULL,
-    [Wait] nvarchar(250) NULL,
-    [Waiting] nvarchar(250) NULL)
+    [VarianceAwaiting] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblFatora', N'BillState') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [BillState] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'BranchID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [BranchID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'BranchKey') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [BranchKey] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'CheckInDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CheckInDate] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'CheckOutDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CheckOutDate] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'CompanyID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CompanyID] bigint NULL DEFAULT 0
@@ -1503,8 +1461,6 @@ IF COL_LENGTH(N'dbo.TblFatora', N'Del') IS NULL ALTER TABLE [dbo].[TblFatora] AD
 IF COL_LENGTH(N'dbo.TblFatora', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DeleteUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'Discount') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Discount] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'Docs') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Docs] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentClassification] tinyint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'DocumentDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'DocumentDateSadad') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentDateSadad] nvarchar(250) NULL
@@ -1521,7 +1477,6 @@ IF COL_LENGTH(N'dbo.TblFatora', N'EstehqaqDate') IS NULL ALTER TABLE [dbo].[TblF
 IF COL_LENGTH(N'dbo.TblFatora', N'EstelamType') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [EstelamType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ExpectedDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ExpectedDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'ExpenseAllocationMode') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ExpenseAllocationMode] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'Family') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Family] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlbaqy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlbaqy] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlkhasm') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlkhasm] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlmadfo') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlmadfo] nvarchar(250) NULL
@@ -1551,21 +1506,17 @@ IF COL_LENGTH(N'dbo.TblFatora', N'GarmetraAmalID') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblFatora', N'HajezDocumentType') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [HajezDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'HajezID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [HajezID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'HasMarbleDetails') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [HasMarbleDetails] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'HeaderStoreID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [HeaderStoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'KeyId') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [KeyId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ManufacturingBatchVersion') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ManufacturingBatchVersion] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'Net') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Net] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'Note') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'OfflineRef') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [OfflineRef] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'OrderClosedBy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [OrderClosedBy] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'OrderPathID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [OrderPathID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'OrderState') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [OrderState] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'Paid') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Paid] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ProjectID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ProjectID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ProjectItemID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ProjectItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'QaidID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [QaidID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'RealCheckOutDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [RealCheckOutDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'Remaining') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Remaining] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'RolloverID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [RolloverID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'RoomID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [RoomID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'RoomStatus') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [RoomStatus] nvarchar(250) NULL
@@ -1573,13 +1524,11 @@ IF COL_LENGTH(N'dbo.TblFatora', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblFator
 IF COL_LENGTH(N'dbo.TblFatora', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [SaveTime] time NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'Sheet') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Sheet] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'SheetID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [SheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ShiftID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ShiftID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ShippingComID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ShippingComID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'SourcePrescriptionID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [SourcePrescriptionID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'StoreID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [StoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ToStoreID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ToStoreID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'Total') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Total] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ToTreeCostID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ToTreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'TreeCostID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [TreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'TreeID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [TreeID] bigint NULL DEFAULT 0
@@ -1587,10 +1536,7 @@ IF COL_LENGTH(N'dbo.TblFatora', N'TreeID_2') IS NULL ALTER TABLE [dbo].[TblFator
 IF COL_LENGTH(N'dbo.TblFatora', N'TreeID_Card') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [TreeID_Card] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'TreeID_Khazena') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [TreeID_Khazena] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'TreeID_Mandob') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [TreeID_Mandob] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'UserNo') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [UserNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'VarianceAwaiting') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [VarianceAwaiting] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'Wait') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Wait] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'Waiting') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Waiting] nvarchar(250) NULL
 
 --[TblFatoraCostSource]
 IF OBJECT_ID(N'dbo.TblFatoraCostSource', N'U') IS NULL CREATE TABLE [dbo].[TblFatoraCostSource] (
@@ -1620,7 +1566,6 @@ IF COL_LENGTH(N'dbo.TblFatoraCostSource', N'SourceTreeID') IS NULL ALTER TABLE [
 --[TblFatoraExpense]
 IF OBJECT_ID(N'dbo.TblFatoraExpense', N'U') IS NULL CREATE TABLE [dbo].[TblFatoraExpense] (
     [ExpenseID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Credit] decimal(18,3) NULL DEFAULT 0,
     [CurrCredit] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
@@ -1633,7 +1578,6 @@ IF OBJECT_ID(N'dbo.TblFatoraExpense', N'U') IS NULL CREATE TABLE [dbo].[TblFator
     [SourceProductID] bigint NULL DEFAULT 0,
     [TemplateExpenseID] bigint NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblFatoraExpense', N'Credit') IS NULL ALTER TABLE [dbo].[TblFatoraExpense] ADD [Credit] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraExpense', N'CurrCredit') IS NULL ALTER TABLE [dbo].[TblFatoraExpense] ADD [CurrCredit] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraExpense', N'CurrID') IS NULL ALTER TABLE [dbo].[TblFatoraExpense] ADD [CurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraExpense', N'CurrSarf') IS NULL ALTER TABLE [dbo].[TblFatoraExpense] ADD [CurrSarf] decimal(18,3) NULL DEFAULT 0
@@ -1657,7 +1601,6 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [Almadfo] nvarchar(250) NULL,
     [AltahmelQema] nvarchar(250) NULL,
     [Altol] nvarchar(250) NULL,
-    [BarcodeID] bit NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CarIDNo] nvarchar(250) NULL,
     [CostAllocationPercent] decimal(18,3) NULL DEFAULT 0,
@@ -1669,9 +1612,6 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [CysarexBarcodeID] nvarchar(250) NULL,
     [DocNo] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
-    [DocumentWait] int NULL DEFAULT 0,
-    [EditDate] date NULL,
-    [EditTime] time(7) NULL,
     [EiadaNo] bigint NULL DEFAULT 0,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
     [ExpectedDate] datetime NULL,
@@ -1709,10 +1649,8 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [Printed] nvarchar(250) NULL,
     [ProjectID] bigint NULL DEFAULT 0,
     [ProjectItemID] bigint NULL DEFAULT 0,
-    [QaidID] bigint NULL DEFAULT 0,
     [RecNote] nvarchar(max) NULL,
     [Sar] decimal(18,3) NULL DEFAULT 0,
-    [SaveUser] bigint NULL DEFAULT 0,
     [SilaLineOrder] bigint NULL DEFAULT 0,
     [SlahiaDate] date NULL,
     [StoreID] bigint NULL DEFAULT 0,
@@ -1733,7 +1671,6 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Alhozma') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Almadfo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Almadfo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'AltahmelQema') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [AltahmelQema] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Altol') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Altol] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'BarcodeID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [BarcodeID] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'BranchID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CarIDNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CarIDNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CostAllocationPercent') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CostAllocationPercent] decimal(18,3) NULL DEFAULT 0
@@ -1745,9 +1682,6 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CysarexBarcode') IS NULL ALTER TABLE [db
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CysarexBarcodeID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CysarexBarcodeID] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'DocNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [DocNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [DocumentType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'DocumentWait') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [DocumentWait] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'EditDate') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [EditDate] date NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'EditTime') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [EiadaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'EiadaTypeNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [EiadaTypeNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ExpectedDate') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ExpectedDate] datetime NULL
@@ -1785,10 +1719,8 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Note') IS NULL ALTER TABLE [dbo].[TblFat
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Printed') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Printed] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ProjectID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ProjectID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ProjectItemID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ProjectItemID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'QaidID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [QaidID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'RecNote') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [RecNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Sar') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Sar] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'SilaLineOrder') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [SilaLineOrder] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'SlahiaDate') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [SlahiaDate] date NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'StoreID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [StoreID] bigint NULL DEFAULT 0
@@ -1843,7 +1775,6 @@ IF OBJECT_ID(N'dbo.TblFinancialTxn', N'U') IS NULL CREATE TABLE [dbo].[TblFinanc
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
-    [Family] nvarchar(250) NULL,
     [FinancialTxnID] bigint NULL DEFAULT 0,
     [HeaderTreeCostID] bigint NULL DEFAULT 0,
     [HeaderTreeID] bigint NULL DEFAULT 0,
@@ -1877,7 +1808,6 @@ IF COL_LENGTH(N'dbo.TblFinancialTxn', N'DocumentWait') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'EditDate') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'EditTime') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'EditUser') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [EditUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFinancialTxn', N'Family') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [Family] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'FinancialTxnID') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [FinancialTxnID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'HeaderTreeCostID') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [HeaderTreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'HeaderTreeID') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [HeaderTreeID] bigint NULL DEFAULT 0
@@ -1939,7 +1869,6 @@ IF OBJECT_ID(N'dbo.TblGarmetraAmal', N'U') IS NULL CREATE TABLE [dbo].[TblGarmet
     [OrderFatoraID] bigint NULL DEFAULT 0,
     [OrderSheetID] bigint NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
-    [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidID_GarmetraAmalClose] bigint NULL DEFAULT 0,
     [QaidID_GarmetraAmalCost] bigint NULL DEFAULT 0,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -1971,7 +1900,6 @@ IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'ItemID') IS NULL ALTER TABLE [dbo].[TblG
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'OrderFatoraID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [OrderFatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'OrderSheetID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [OrderSheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'ProjectID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [ProjectID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'ProjectItemID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [ProjectItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'QaidID_GarmetraAmalClose') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [QaidID_GarmetraAmalClose] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'QaidID_GarmetraAmalCost') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [QaidID_GarmetraAmalCost] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -2033,10 +1961,8 @@ IF COL_LENGTH(N'dbo.TblGeneralArchiveFolder', N'SaveUser') IS NULL ALTER TABLE [
 
 --[TblGroupAndSheet]
 IF OBJECT_ID(N'dbo.TblGroupAndSheet', N'U') IS NULL CREATE TABLE [dbo].[TblGroupAndSheet] (
-    [DocumentType] bigint NULL DEFAULT 0,
     [GroupNo] bigint NULL DEFAULT 0,
     [SheetID] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblGroupAndSheet', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblGroupAndSheet] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGroupAndSheet', N'GroupNo') IS NULL ALTER TABLE [dbo].[TblGroupAndSheet] ADD [GroupNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGroupAndSheet', N'SheetID') IS NULL ALTER TABLE [dbo].[TblGroupAndSheet] ADD [SheetID] bigint NULL DEFAULT 0
 
@@ -2120,7 +2046,6 @@ IF OBJECT_ID(N'dbo.TblInventoryEffectiveMovementLink', N'U') IS NULL CREATE TABL
     [OriginDocumentType] bigint NULL DEFAULT 0,
     [OriginFatoraID] bigint NULL DEFAULT 0,
     [RecordedBy] nvarchar(250) NULL,
-    [SheetID] bigint NULL DEFAULT 0,
     [SourceDocumentType] bigint NULL DEFAULT 0,
     [SourceFatoraID] bigint NULL DEFAULT 0,
     [SourceJardSessionLineID] bigint NULL DEFAULT 0,
@@ -2138,7 +2063,6 @@ IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'NominalDate') IS NULL 
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'OriginDocumentType') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [OriginDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'OriginFatoraID') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [OriginFatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'RecordedBy') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [RecordedBy] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'SheetID') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [SheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'SourceDocumentType') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [SourceDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'SourceFatoraID') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [SourceFatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'SourceJardSessionLineID') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [SourceJardSessionLineID] bigint NULL DEFAULT 0
@@ -2256,8 +2180,6 @@ IF COL_LENGTH(N'dbo.TblInvoicePaymentPreference', N'ShowPaymentForm') IS NULL AL
 IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [ItemID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Attribute] nvarchar(250) NULL,
-    [Balance] decimal(18,3) NULL DEFAULT 0,
-    [Bytes] varbinary(max) NULL,
     [CarHajez] nvarchar(250) NULL,
     [CarHajezDate] datetime NULL,
     [CarHajezName] nvarchar(250) NULL,
@@ -2269,8 +2191,6 @@ IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [CarStoreDate] datetime NULL,
     [CarStoreName] nvarchar(250) NULL,
     [CarYearMade] nvarchar(250) NULL,
-    [CategoryID] bigint NULL DEFAULT 0,
-    [Col5] nvarchar(250) NULL,
     [CollapsedName] nvarchar(250) NULL,
     [DefultItemBarcode] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
@@ -2287,7 +2207,6 @@ IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [IsMorajaa] bit NULL DEFAULT 0,
     [IsRoom] bit NULL DEFAULT 0,
     [ItemAlwasf] nvarchar(max) NULL,
-    [ItemBarcode] nvarchar(250) NULL,
     [ItemBarPrinter] nvarchar(250) NULL,
     [ItemCost] decimal(21,6) NULL DEFAULT 0,
     [ItemCurrID] bigint NULL DEFAULT 0,
@@ -2326,9 +2245,6 @@ IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [MontajColor3] nvarchar(250) NULL,
     [MontajColor4] nvarchar(250) NULL,
     [MontajColor5] nvarchar(250) NULL,
-    [Name] nvarchar(250) NULL,
-    [Number] bigint NULL DEFAULT 0,
-    [ParentName] nvarchar(250) NULL,
     [RoomCareType] bigint NULL DEFAULT 0,
     [RoomCount] bigint NULL DEFAULT 0,
     [RoomFloor] nvarchar(250) NULL,
@@ -2336,14 +2252,8 @@ IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [RoomStatus] nvarchar(250) NULL,
     [RoomType] bigint NULL DEFAULT 0,
     [SmartDeviceID] bigint NULL DEFAULT 0,
-    [SortOrder] int NULL DEFAULT 0,
-    [Stock] nvarchar(250) NULL,
-    [TreeID] bigint NULL DEFAULT 0,
-    [UnitID] bigint NULL DEFAULT 0,
-    [Value] decimal(18,3) NULL DEFAULT 0)
+    [Stock] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblItem', N'Attribute') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Attribute] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'Balance') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Balance] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblItem', N'Bytes') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Bytes] varbinary(max) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CarHajez') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarHajez] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CarHajezDate') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarHajezDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CarHajezName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarHajezName] nvarchar(250) NULL
@@ -2355,8 +2265,6 @@ IF COL_LENGTH(N'dbo.TblItem', N'CarStore') IS NULL ALTER TABLE [dbo].[TblItem] A
 IF COL_LENGTH(N'dbo.TblItem', N'CarStoreDate') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarStoreDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CarStoreName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarStoreName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CarYearMade') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarYearMade] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'CategoryID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CategoryID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblItem', N'Col5') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Col5] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CollapsedName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CollapsedName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'DefultItemBarcode') IS NULL ALTER TABLE [dbo].[TblItem] ADD [DefultItemBarcode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'Del') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Del] int NULL DEFAULT 0
@@ -2373,7 +2281,6 @@ IF COL_LENGTH(N'dbo.TblItem', N'IsKashf') IS NULL ALTER TABLE [dbo].[TblItem] AD
 IF COL_LENGTH(N'dbo.TblItem', N'IsMorajaa') IS NULL ALTER TABLE [dbo].[TblItem] ADD [IsMorajaa] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'IsRoom') IS NULL ALTER TABLE [dbo].[TblItem] ADD [IsRoom] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemAlwasf') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemAlwasf] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'ItemBarcode') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemBarcode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemBarPrinter') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemBarPrinter] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemCost') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemCost] decimal(21,6) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemCurrID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemCurrID] bigint NULL DEFAULT 0
@@ -2412,9 +2319,6 @@ IF COL_LENGTH(N'dbo.TblItem', N'MontajColor2') IS NULL ALTER TABLE [dbo].[TblIte
 IF COL_LENGTH(N'dbo.TblItem', N'MontajColor3') IS NULL ALTER TABLE [dbo].[TblItem] ADD [MontajColor3] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'MontajColor4') IS NULL ALTER TABLE [dbo].[TblItem] ADD [MontajColor4] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'MontajColor5') IS NULL ALTER TABLE [dbo].[TblItem] ADD [MontajColor5] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'Name') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'Number') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Number] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblItem', N'ParentName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ParentName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'RoomCareType') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomCareType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'RoomCount') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomCount] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'RoomFloor') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomFloor] nvarchar(250) NULL
@@ -2422,11 +2326,7 @@ IF COL_LENGTH(N'dbo.TblItem', N'RoomNo') IS NULL ALTER TABLE [dbo].[TblItem] ADD
 IF COL_LENGTH(N'dbo.TblItem', N'RoomStatus') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomStatus] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'RoomType') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'SmartDeviceID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [SmartDeviceID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblItem', N'SortOrder') IS NULL ALTER TABLE [dbo].[TblItem] ADD [SortOrder] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'Stock') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Stock] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'TreeID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [TreeID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblItem', N'UnitID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [UnitID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblItem', N'Value') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Value] decimal(18,3) NULL DEFAULT 0
 
 --[TblItemGift]
 IF OBJECT_ID(N'dbo.TblItemGift', N'U') IS NULL CREATE TABLE [dbo].[TblItemGift] (
@@ -2547,7 +2447,6 @@ IF OBJECT_ID(N'dbo.TblKhedma', N'U') IS NULL CREATE TABLE [dbo].[TblKhedma] (
     [PayMethod] nvarchar(250) NULL,
     [Prescription] nvarchar(250) NULL,
     [QaidID] bigint NULL DEFAULT 0,
-    [RequestedDate] datetime NULL,
     [RoomChargeEnterNo] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -2592,7 +2491,6 @@ IF COL_LENGTH(N'dbo.TblKhedma', N'PatientHistory') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblKhedma', N'PayMethod') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [PayMethod] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'Prescription') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Prescription] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'QaidID') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [QaidID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblKhedma', N'RequestedDate') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [RequestedDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'RoomChargeEnterNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [RoomChargeEnterNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [SaveTime] time(7) NULL
@@ -2686,7 +2584,6 @@ IF OBJECT_ID(N'dbo.TblLabDeviceMessage', N'U') IS NULL CREATE TABLE [dbo].[TblLa
     [MessageControlID] bigint NULL DEFAULT 0,
     [MessageType] bigint NULL DEFAULT 0,
     [ParsedAt] datetime NULL,
-    [Preview] nvarchar(250) NULL,
     [ProcessingID] bigint NULL DEFAULT 0,
     [RawHash] nvarchar(250) NULL,
     [RawText] nvarchar(max) NULL,
@@ -2701,7 +2598,6 @@ IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'InstrumentID') IS NULL ALTER TABLE [
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'MessageControlID') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [MessageControlID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'MessageType') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [MessageType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ParsedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [ParsedAt] datetime NULL
-IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'Preview') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [Preview] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ProcessingID') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [ProcessingID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'RawHash') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [RawHash] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'RawText') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [RawText] nvarchar(max) NULL
@@ -2768,13 +2664,11 @@ IF OBJECT_ID(N'dbo.TblLabExternalRequest', N'U') IS NULL CREATE TABLE [dbo].[Tbl
     [EiadaNo] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [PostedQaidID] bigint NULL DEFAULT 0,
-    [RequestedDate] datetime NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [Sex] nvarchar(250) NULL,
     [SickNo] bigint NULL DEFAULT 0,
-    [SourceEncounterID] bigint NULL DEFAULT 0,
     [SupplierTreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'BirthDate') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [BirthDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'CaseName') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [CaseName] nvarchar(250) NULL
@@ -2786,13 +2680,11 @@ IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'EditUser') IS NULL ALTER TABLE [db
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [EiadaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'Note') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'PostedQaidID') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [PostedQaidID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'RequestedDate') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [RequestedDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'Sex') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [Sex] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SickNo') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SickNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SourceEncounterID') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SourceEncounterID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SupplierTreeID') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SupplierTreeID] bigint NULL DEFAULT 0
 
 --[TblLabInstrument]
@@ -2817,8 +2709,7 @@ IF OBJECT_ID(N'dbo.TblLabInstrument', N'U') IS NULL CREATE TABLE [dbo].[TblLabIn
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
-    [SerialNumber] nvarchar(250) NULL,
-    [TotalCount] bigint NULL DEFAULT 0)
+    [SerialNumber] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblLabInstrument', N'CharsetName') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [CharsetName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabInstrument', N'Del') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabInstrument', N'DeviceFamily') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [DeviceFamily] nvarchar(250) NULL
@@ -2839,7 +2730,6 @@ IF COL_LENGTH(N'dbo.TblLabInstrument', N'SaveDate') IS NULL ALTER TABLE [dbo].[T
 IF COL_LENGTH(N'dbo.TblLabInstrument', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblLabInstrument', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabInstrument', N'SerialNumber') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [SerialNumber] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblLabInstrument', N'TotalCount') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [TotalCount] bigint NULL DEFAULT 0
 
 --[TblLabMahlol]
 IF OBJECT_ID(N'dbo.TblLabMahlol', N'U') IS NULL CREATE TABLE [dbo].[TblLabMahlol] (
@@ -2869,8 +2759,7 @@ IF OBJECT_ID(N'dbo.TblLabNormalValue', N'U') IS NULL CREATE TABLE [dbo].[TblLabN
     [EiadaNo] bigint NULL DEFAULT 0,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
-    [LabMahlolNo] bigint NULL DEFAULT 0,
-    [LabNormalValue] decimal(18,3) NULL DEFAULT 0)
+    [LabMahlolNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'Del') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [DeleteUser] bigint NULL DEFAULT 0
@@ -2878,7 +2767,6 @@ IF COL_LENGTH(N'dbo.TblLabNormalValue', N'EiadaNo') IS NULL ALTER TABLE [dbo].[T
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'EiadaTypeNo') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [EiadaTypeNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'ItemID') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'LabMahlolNo') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [LabMahlolNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabNormalValue', N'LabNormalValue') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [LabNormalValue] decimal(18,3) NULL DEFAULT 0
 
 --[TblLabProfileReference]
 IF OBJECT_ID(N'dbo.TblLabProfileReference', N'U') IS NULL CREATE TABLE [dbo].[TblLabProfileReference] (
@@ -3183,21 +3071,15 @@ IF OBJECT_ID(N'dbo.TblLabResultTemplateField', N'U') IS NULL CREATE TABLE [dbo].
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
-    [EiadaName] nvarchar(250) NULL,
-    [ExamNo] bigint NULL DEFAULT 0,
     [FieldKey] nvarchar(250) NULL,
     [FieldKind] nvarchar(250) NULL,
     [FieldLabel] nvarchar(250) NULL,
-    [FieldNames] nvarchar(250) NULL,
     [GroupName] nvarchar(250) NULL,
     [IsRequired] bit NULL DEFAULT 0,
-    [ItemCode] nvarchar(250) NULL,
-    [OldName] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [TemplateID] bigint NULL DEFAULT 0,
-    [TemplateTitle] nvarchar(250) NULL,
     [UnitLabel] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'ConfigOptions') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [ConfigOptions] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'Del') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [Del] int NULL DEFAULT 0
@@ -3205,21 +3087,15 @@ IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'DisplayOrder') IS NULL ALTER T
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'EditDate') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'EditTime') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'EditUser') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [EditUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'EiadaName') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [EiadaName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'ExamNo') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [ExamNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'FieldKey') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [FieldKey] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'FieldKind') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [FieldKind] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'FieldLabel') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [FieldLabel] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'FieldNames') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [FieldNames] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'GroupName') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [GroupName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'IsRequired') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [IsRequired] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'ItemCode') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [ItemCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'OldName') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [OldName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'TemplateID') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [TemplateID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'TemplateTitle') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [TemplateTitle] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'UnitLabel') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [UnitLabel] nvarchar(250) NULL
 
 --[TblLabResultValue]
@@ -3494,7 +3370,6 @@ IF COL_LENGTH(N'dbo.TblLabTubeType', N'TubeName') IS NULL ALTER TABLE [dbo].[Tbl
 --[TblMainDeviceClaim]
 IF OBJECT_ID(N'dbo.TblMainDeviceClaim', N'U') IS NULL CREATE TABLE [dbo].[TblMainDeviceClaim] (
     [ClaimedUtc] datetime NULL,
-    [DbNow] nvarchar(250) NULL,
     [DeviceFingerprint] nvarchar(250) NULL,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
@@ -3510,12 +3385,10 @@ IF OBJECT_ID(N'dbo.TblMainDeviceClaim', N'U') IS NULL CREATE TABLE [dbo].[TblMai
     [SaveDate] date NULL,
     [SaveTime] time(0) NULL,
     [ServiceVersion] nvarchar(250) NULL,
-    [TableReady] bit NULL DEFAULT 0,
     [TakeoverRequestedBy] nvarchar(250) NULL,
     [TakeoverRequestedUtc] datetime NULL,
     [WorkersJson] nvarchar(max) NULL)
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'ClaimedUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [ClaimedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'DbNow') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [DbNow] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'DeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [DeviceFingerprint] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [EditTime] time(7) NULL
@@ -3531,7 +3404,6 @@ IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'MachineName') IS NULL ALTER TABLE [db
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [SaveTime] time(0) NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'ServiceVersion') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [ServiceVersion] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'TableReady') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [TableReady] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'TakeoverRequestedBy') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [TakeoverRequestedBy] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'TakeoverRequestedUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [TakeoverRequestedUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'WorkersJson') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [WorkersJson] nvarchar(max) NULL
@@ -3561,19 +3433,15 @@ IF OBJECT_ID(N'dbo.TblManufacturingBatchContribution', N'U') IS NULL CREATE TABL
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [OutputLineID] bigint NULL DEFAULT 0,
-    [Quantity] decimal(18,3) NULL DEFAULT 0,
     [RawLineID] bigint NULL DEFAULT 0,
-    [RecipeLineID] bigint NULL DEFAULT 0,
-    [RecipeQuantity] decimal(18,3) NULL DEFAULT 0)
+    [RecipeLineID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'ActualBaseQuantity') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [ActualBaseQuantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'ActualCost') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [ActualCost] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'OutputLineID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [OutputLineID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'Quantity') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [Quantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'RawLineID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [RawLineID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'RecipeLineID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [RecipeLineID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'RecipeQuantity') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [RecipeQuantity] decimal(18,3) NULL DEFAULT 0
 
 --[TblManufacturingBatchExpenseOrigin]
 IF OBJECT_ID(N'dbo.TblManufacturingBatchExpenseOrigin', N'U') IS NULL CREATE TABLE [dbo].[TblManufacturingBatchExpenseOrigin] (
@@ -3757,9 +3625,6 @@ IF OBJECT_ID(N'dbo.TblMarbleCutWage', N'U') IS NULL CREATE TABLE [dbo].[TblMarbl
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
-    [EditDate] date NULL,
-    [EditTime] time(7) NULL,
-    [EditUser] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [GroupID] bigint NULL DEFAULT 0,
     [ItemNisbaID] bigint NULL DEFAULT 0,
@@ -3767,7 +3632,6 @@ IF OBJECT_ID(N'dbo.TblMarbleCutWage', N'U') IS NULL CREATE TABLE [dbo].[TblMarbl
     [NetMaterialCurrency] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
-    [SaveUser] bigint NULL DEFAULT 0,
     [TechnicianName] nvarchar(250) NULL,
     [TechnicianTreeID] bigint NULL DEFAULT 0,
     [WageBase] nvarchar(250) NULL,
@@ -3780,9 +3644,6 @@ IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'DeleteDate') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [DeleteUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [DocumentType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [EditDate] date NULL
-IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [EditTime] time(7) NULL
-IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'EditUser') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'GroupID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [GroupID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'ItemNisbaID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [ItemNisbaID] bigint NULL DEFAULT 0
@@ -3790,7 +3651,6 @@ IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'MaterialLineID') IS NULL ALTER TABLE [d
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'NetMaterialCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [NetMaterialCurrency] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [SaveTime] time(7) NULL
-IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'TechnicianName') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [TechnicianName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'TechnicianTreeID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [TechnicianTreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'WageBase') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [WageBase] nvarchar(250) NULL
@@ -3812,7 +3672,6 @@ IF OBJECT_ID(N'dbo.TblMarbleDailyWage', N'U') IS NULL CREATE TABLE [dbo].[TblMar
     [JournalDocumentID] bigint NULL DEFAULT 0,
     [JournalSheetID] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
-    [Owned] nvarchar(250) NULL,
     [QaidID] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -3832,7 +3691,6 @@ IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'ExpenseTreeID') IS NULL ALTER TABLE [
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'JournalDocumentID') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [JournalDocumentID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'JournalSheetID') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [JournalSheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'Note') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [Note] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'Owned') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [Owned] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'QaidID') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [QaidID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [SaveTime] time(7) NULL
@@ -3891,7 +3749,6 @@ IF COL_LENGTH(N'dbo.TblMarbleGroup', N'WidthCm') IS NULL ALTER TABLE [dbo].[TblM
 
 --[TblMarbleOperation]
 IF OBJECT_ID(N'dbo.TblMarbleOperation', N'U') IS NULL CREATE TABLE [dbo].[TblMarbleOperation] (
-    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Category] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
@@ -3902,11 +3759,9 @@ IF OBJECT_ID(N'dbo.TblMarbleOperation', N'U') IS NULL CREATE TABLE [dbo].[TblMar
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
-    [FatoraHarakaID] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [GroupID] bigint NULL DEFAULT 0,
     [InvoiceLineID] bigint NULL DEFAULT 0,
-    [ItemNisbaID] bigint NULL DEFAULT 0,
     [ManualSalesQuantity] decimal(18,3) NULL DEFAULT 0,
     [ManualWageQuantity] decimal(18,3) NULL DEFAULT 0,
     [NetServiceCurrency] nvarchar(250) NULL,
@@ -3940,11 +3795,9 @@ IF COL_LENGTH(N'dbo.TblMarbleOperation', N'Edges') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'EditUser') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [EditUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleOperation', N'FatoraHarakaID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [FatoraHarakaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'GroupID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [GroupID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'InvoiceLineID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [InvoiceLineID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleOperation', N'ItemNisbaID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [ItemNisbaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'ManualSalesQuantity') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [ManualSalesQuantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'ManualWageQuantity') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [ManualWageQuantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'NetServiceCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [NetServiceCurrency] nvarchar(250) NULL
@@ -4376,7 +4229,6 @@ IF COL_LENGTH(N'dbo.TblMedicalSpecialtyModule', N'SortOrder') IS NULL ALTER TABL
 
 --[TblMedicalTextTemplate]
 IF OBJECT_ID(N'dbo.TblMedicalTextTemplate', N'U') IS NULL CREATE TABLE [dbo].[TblMedicalTextTemplate] (
-    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
@@ -4685,18 +4537,14 @@ IF OBJECT_ID(N'dbo.TblPatientProblemList', N'U') IS NULL CREATE TABLE [dbo].[Tbl
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [CurrentTreatment] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
-    [LastReviewDate] datetime NULL,
     [Notes] nvarchar(max) NULL,
-    [OnsetDate] datetime NULL,
     [ProblemName] nvarchar(250) NULL,
     [Severity] varchar(20) NULL,
     [SickNo] bigint NULL DEFAULT 0,
     [Status] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'CurrentTreatment') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [CurrentTreatment] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'Del') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [Del] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblPatientProblemList', N'LastReviewDate') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [LastReviewDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'Notes') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [Notes] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblPatientProblemList', N'OnsetDate') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [OnsetDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'ProblemName') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [ProblemName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'Severity') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [Severity] varchar(20) NULL
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'SickNo') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [SickNo] bigint NULL DEFAULT 0
@@ -4741,10 +4589,8 @@ IF COL_LENGTH(N'dbo.TblPresFrquency', N'TimesPerDay') IS NULL ALTER TABLE [dbo].
 
 --[TblPresName]
 IF OBJECT_ID(N'dbo.TblPresName', N'U') IS NULL CREATE TABLE [dbo].[TblPresName] (
-    [Del] int NULL DEFAULT 0,
     [MedicationId] bigint NULL DEFAULT 0,
     [MedicationName] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblPresName', N'Del') IS NULL ALTER TABLE [dbo].[TblPresName] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresName', N'MedicationId') IS NULL ALTER TABLE [dbo].[TblPresName] ADD [MedicationId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresName', N'MedicationName') IS NULL ALTER TABLE [dbo].[TblPresName] ADD [MedicationName] nvarchar(250) NULL
 
@@ -4911,12 +4757,12 @@ IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSet
     [CompanyMessage] nvarchar(max) NULL,
     [CostAsSarShra] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
-    [DecimalsAmount] decimal(18,3) NULL DEFAULT 0,
-    [DecimalsCost] decimal(18,3) NULL DEFAULT 0,
-    [DecimalsPercent] decimal(18,3) NULL DEFAULT 0,
-    [DecimalsPrice] decimal(18,3) NULL DEFAULT 0,
-    [DecimalsQuantity] decimal(18,3) NULL DEFAULT 0,
-    [DecimalsRate] decimal(18,3) NULL DEFAULT 0,
+    [DecimalsAmount] tinyint NULL,
+    [DecimalsCost] tinyint NULL,
+    [DecimalsPercent] tinyint NULL,
+    [DecimalsPrice] tinyint NULL,
+    [DecimalsQuantity] tinyint NULL,
+    [DecimalsRate] tinyint NULL,
     [defult_curr] nvarchar(250) NULL,
     [DefultUnity] int NULL DEFAULT 0,
     [DeskSlimmingEnabled] bit NULL DEFAULT 0,
@@ -5066,12 +4912,12 @@ IF COL_LENGTH(N'dbo.TblProgSetting', N'CodePrinter') IS NULL ALTER TABLE [dbo].[
 IF COL_LENGTH(N'dbo.TblProgSetting', N'CompanyMessage') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [CompanyMessage] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'CostAsSarShra') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [CostAsSarShra] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'CurrID') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [CurrID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'DecimalsAmount') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DecimalsAmount] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'DecimalsCost') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DecimalsCost] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'DecimalsPercent') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DecimalsPercent] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'DecimalsPrice') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DecimalsPrice] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'DecimalsQuantity') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DecimalsQuantity] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'DecimalsRate') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DecimalsRate] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'DecimalsAmount') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DecimalsAmount] tinyint NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'DecimalsCost') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DecimalsCost] tinyint NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'DecimalsPercent') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DecimalsPercent] tinyint NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'DecimalsPrice') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DecimalsPrice] tinyint NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'DecimalsQuantity') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DecimalsQuantity] tinyint NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'DecimalsRate') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DecimalsRate] tinyint NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'defult_curr') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [defult_curr] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DefultUnity') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DefultUnity] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DeskSlimmingEnabled') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DeskSlimmingEnabled] bit NULL DEFAULT 0
@@ -5207,9 +5053,6 @@ IF OBJECT_ID(N'dbo.TblProject', N'U') IS NULL CREATE TABLE [dbo].[TblProject] (
     [EditUser] bigint NULL DEFAULT 0,
     [EstimatedCost] decimal(18,3) NULL DEFAULT 0,
     [HideProject] bit NULL DEFAULT 0,
-    [Name] nvarchar(250) NULL,
-    [Number] bigint NULL DEFAULT 0,
-    [ParentName] nvarchar(250) NULL,
     [ProjectDetails] nvarchar(max) NULL,
     [ProjectName] nvarchar(250) NULL,
     [ProjectNo] bigint NULL DEFAULT 0,
@@ -5234,9 +5077,6 @@ IF COL_LENGTH(N'dbo.TblProject', N'EditTime') IS NULL ALTER TABLE [dbo].[TblProj
 IF COL_LENGTH(N'dbo.TblProject', N'EditUser') IS NULL ALTER TABLE [dbo].[TblProject] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProject', N'EstimatedCost') IS NULL ALTER TABLE [dbo].[TblProject] ADD [EstimatedCost] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProject', N'HideProject') IS NULL ALTER TABLE [dbo].[TblProject] ADD [HideProject] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProject', N'Name') IS NULL ALTER TABLE [dbo].[TblProject] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProject', N'Number') IS NULL ALTER TABLE [dbo].[TblProject] ADD [Number] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProject', N'ParentName') IS NULL ALTER TABLE [dbo].[TblProject] ADD [ParentName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProject', N'ProjectDetails') IS NULL ALTER TABLE [dbo].[TblProject] ADD [ProjectDetails] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblProject', N'ProjectName') IS NULL ALTER TABLE [dbo].[TblProject] ADD [ProjectName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProject', N'ProjectNo') IS NULL ALTER TABLE [dbo].[TblProject] ADD [ProjectNo] bigint NULL DEFAULT 0
@@ -5257,13 +5097,11 @@ IF OBJECT_ID(N'dbo.TblProjectItem', N'U') IS NULL CREATE TABLE [dbo].[TblProject
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [HideItem] bit NULL DEFAULT 0,
-    [ItemCount] int NULL DEFAULT 0,
     [ItemName] nvarchar(max) NULL,
     [ItemNo] bigint NULL DEFAULT 0,
     [LastAlertThreshold] nvarchar(250) NULL,
     [Note] nvarchar(max) NULL,
     [PlannedCost] decimal(18,3) NULL DEFAULT 0,
-    [PlannedTotal] decimal(18,3) NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -5277,13 +5115,11 @@ IF COL_LENGTH(N'dbo.TblProjectItem', N'EditDate') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblProjectItem', N'EditTime') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblProjectItem', N'EditUser') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProjectItem', N'HideItem') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [HideItem] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProjectItem', N'ItemCount') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [ItemCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProjectItem', N'ItemName') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [ItemName] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblProjectItem', N'ItemNo') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [ItemNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProjectItem', N'LastAlertThreshold') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [LastAlertThreshold] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProjectItem', N'Note') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblProjectItem', N'PlannedCost') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [PlannedCost] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProjectItem', N'PlannedTotal') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [PlannedTotal] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProjectItem', N'ProjectID') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [ProjectID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProjectItem', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblProjectItem', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [SaveTime] time(7) NULL
@@ -5351,19 +5187,14 @@ IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'WithinTolerance') IS NULL ALTER TABL
 --[TblQaid]
 IF OBJECT_ID(N'dbo.TblQaid', N'U') IS NULL CREATE TABLE [dbo].[TblQaid] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Amount] decimal(18,3) NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
-    [CDa] nvarchar(250) NULL,
-    [CMa] nvarchar(250) NULL,
-    [Credit] decimal(18,3) NULL DEFAULT 0,
     [Curr] nvarchar(250) NULL,
     [CurrCost] decimal(18,3) NULL DEFAULT 0,
-    [CurrDa] nvarchar(250) NULL,
+    [CurrDa] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
-    [CurrMa] nvarchar(250) NULL,
+    [CurrMa] decimal(18,3) NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
-    [da] nvarchar(250) NULL,
-    [Debit] decimal(18,3) NULL DEFAULT 0,
+    [da] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
     [DocumentID] bigint NULL DEFAULT 0,
@@ -5371,37 +5202,29 @@ IF OBJECT_ID(N'dbo.TblQaid', N'U') IS NULL CREATE TABLE [dbo].[TblQaid] (
     [DocumentWait] int NULL DEFAULT 0,
     [EiadaNo] bigint NULL DEFAULT 0,
     [EnterNo] bigint NULL DEFAULT 0,
-    [ForeignLines] nvarchar(250) NULL,
     [GarmetraAmalHarakaType] bigint NULL DEFAULT 0,
     [GarmetraAmalID] bigint NULL DEFAULT 0,
-    [LineCount] bigint NULL DEFAULT 0,
     [LineDate] datetime NULL,
-    [ma] nvarchar(250) NULL,
+    [ma] decimal(18,3) NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [ProjectID] bigint NULL DEFAULT 0,
     [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidID] bigint NULL DEFAULT 0,
     [RecNote] nvarchar(max) NULL,
-    [Score] nvarchar(250) NULL,
     [SetPoint] nvarchar(250) NULL,
     [SetPointNote] nvarchar(max) NULL,
     [SickNo] bigint NULL DEFAULT 0,
     [SilaLineOrder] bigint NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblQaid', N'Amount') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [Amount] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'BranchID') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [BranchID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblQaid', N'CDa') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [CDa] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblQaid', N'CMa') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [CMa] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblQaid', N'Credit') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [Credit] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'Curr') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [Curr] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblQaid', N'CurrCost') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [CurrCost] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblQaid', N'CurrDa') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [CurrDa] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblQaid', N'CurrDa') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [CurrDa] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'CurrID') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [CurrID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblQaid', N'CurrMa') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [CurrMa] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblQaid', N'CurrMa') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [CurrMa] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'CurrSarf') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [CurrSarf] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblQaid', N'da') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [da] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblQaid', N'Debit') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [Debit] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblQaid', N'da') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [da] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'Del') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'DocNo') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [DocNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'DocumentID') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [DocumentID] bigint NULL DEFAULT 0
@@ -5409,18 +5232,15 @@ IF COL_LENGTH(N'dbo.TblQaid', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblQai
 IF COL_LENGTH(N'dbo.TblQaid', N'DocumentWait') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [DocumentWait] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [EiadaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'EnterNo') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [EnterNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblQaid', N'ForeignLines') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [ForeignLines] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblQaid', N'GarmetraAmalHarakaType') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [GarmetraAmalHarakaType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'GarmetraAmalID') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [GarmetraAmalID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblQaid', N'LineCount') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [LineCount] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'LineDate') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [LineDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblQaid', N'ma') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [ma] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblQaid', N'ma') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [ma] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'Note') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblQaid', N'ProjectID') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [ProjectID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'ProjectItemID') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [ProjectItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'QaidID') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [QaidID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'RecNote') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [RecNote] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblQaid', N'Score') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [Score] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblQaid', N'SetPoint') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [SetPoint] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblQaid', N'SetPointNote') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [SetPointNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblQaid', N'SickNo') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [SickNo] bigint NULL DEFAULT 0
@@ -5445,7 +5265,6 @@ IF OBJECT_ID(N'dbo.TblQaidNo', N'U') IS NULL CREATE TABLE [dbo].[TblQaidNo] (
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
-    [Family] nvarchar(250) NULL,
     [IsQaidFirst] bit NULL DEFAULT 0,
     [IsQaidLast] bigint NULL DEFAULT 0,
     [KeyId] bigint NULL DEFAULT 0,
@@ -5478,7 +5297,6 @@ IF COL_LENGTH(N'dbo.TblQaidNo', N'DocumentWait') IS NULL ALTER TABLE [dbo].[TblQ
 IF COL_LENGTH(N'dbo.TblQaidNo', N'EditDate') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'EditTime') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'EditUser') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [EditUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblQaidNo', N'Family') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [Family] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'IsQaidFirst') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [IsQaidFirst] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'IsQaidLast') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [IsQaidLast] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'KeyId') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [KeyId] bigint NULL DEFAULT 0
@@ -5773,13 +5591,9 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [ID] bigint NULL DEFAULT 0,
     [IsMainBranch] bit NULL DEFAULT 0,
     [KhazenaID] bigint NULL DEFAULT 0,
-    [KmiaPay] nvarchar(250) NULL,
-    [KmiaShra] nvarchar(250) NULL,
     [LoanTo] nvarchar(250) NULL,
     [LoanUtc] datetime NULL,
-    [Name] nvarchar(250) NULL,
     [NextNumber] bigint NULL DEFAULT 0,
-    [Number] bigint NULL DEFAULT 0,
     [NumberPadding] nvarchar(250) NULL,
     [NumberPrefix] nvarchar(250) NULL,
     [NumberYear] int NULL DEFAULT 0,
@@ -5787,16 +5601,11 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [OpeningBank] decimal(18,3) NULL DEFAULT 0,
     [OpeningCash] decimal(18,3) NULL DEFAULT 0,
     [OrderWorkflow] nvarchar(250) NULL,
-    [OutputStoreID] bigint NULL DEFAULT 0,
     [Padding] nvarchar(250) NULL,
-    [PaperType] bigint NULL DEFAULT 0,
-    [Prefix] nvarchar(250) NULL,
-    [PrintFatoraTaslem] nvarchar(250) NULL,
     [QaidCurrID] bigint NULL DEFAULT 0,
     [QaidDocumentSing] nvarchar(250) NULL,
     [QaidSheetID] bigint NULL DEFAULT 0,
     [QaidTreeCostID] bigint NULL DEFAULT 0,
-    [RawStoreID] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -5813,7 +5622,6 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [TreeID_AlKhasmAlMoktasab] bigint NULL DEFAULT 0,
     [TreeID_AlKhasmAlMoktasab1] bigint NULL DEFAULT 0,
     [TreeID_CostSale] bigint NULL DEFAULT 0,
-    [TreeID_Customer] bigint NULL DEFAULT 0,
     [TreeID_FatoraTree] bigint NULL DEFAULT 0,
     [TreeID_FatoraTree2] bigint NULL DEFAULT 0,
     [TreeID_MandobMasrof] bigint NULL DEFAULT 0,
@@ -5854,13 +5662,9 @@ IF COL_LENGTH(N'dbo.TblSheet', N'FatoraTreeCostID') IS NULL ALTER TABLE [dbo].[T
 IF COL_LENGTH(N'dbo.TblSheet', N'ID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'IsMainBranch') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [IsMainBranch] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'KhazenaID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [KhazenaID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'KmiaPay') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [KmiaPay] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSheet', N'KmiaShra') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [KmiaShra] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'LoanTo') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [LoanTo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'LoanUtc') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [LoanUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblSheet', N'Name') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'NextNumber') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NextNumber] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'Number') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Number] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'NumberPadding') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberPadding] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'NumberPrefix') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberPrefix] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'NumberYear') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberYear] int NULL DEFAULT 0
@@ -5868,16 +5672,11 @@ IF COL_LENGTH(N'dbo.TblSheet', N'NumberYearly') IS NULL ALTER TABLE [dbo].[TblSh
 IF COL_LENGTH(N'dbo.TblSheet', N'OpeningBank') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OpeningBank] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'OpeningCash') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OpeningCash] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'OrderWorkflow') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OrderWorkflow] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSheet', N'OutputStoreID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OutputStoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'Padding') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Padding] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSheet', N'PaperType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PaperType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'Prefix') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Prefix] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSheet', N'PrintFatoraTaslem') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintFatoraTaslem] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'QaidCurrID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [QaidCurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'QaidDocumentSing') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [QaidDocumentSing] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'QaidSheetID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [QaidSheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'QaidTreeCostID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [QaidTreeCostID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'RawStoreID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [RawStoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -5894,7 +5693,6 @@ IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_AlKhasmAlMasmoh') IS NULL ALTER TABLE [d
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_AlKhasmAlMoktasab') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_AlKhasmAlMoktasab] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_AlKhasmAlMoktasab1') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_AlKhasmAlMoktasab1] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_CostSale') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_CostSale] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_Customer') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_Customer] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_FatoraTree') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_FatoraTree] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_FatoraTree2') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_FatoraTree2] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_MandobMasrof') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_MandobMasrof] bigint NULL DEFAULT 0
@@ -5910,10 +5708,8 @@ IF COL_LENGTH(N'dbo.TblSheet', N'YearNo') IS NULL ALTER TABLE [dbo].[TblSheet] A
 
 --[TblShippingCompany]
 IF OBJECT_ID(N'dbo.TblShippingCompany', N'U') IS NULL CREATE TABLE [dbo].[TblShippingCompany] (
-    [Del] int NULL DEFAULT 0,
     [ShippingComID] bigint NULL DEFAULT 0,
     [ShippingComName] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblShippingCompany', N'Del') IS NULL ALTER TABLE [dbo].[TblShippingCompany] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblShippingCompany', N'ShippingComID') IS NULL ALTER TABLE [dbo].[TblShippingCompany] ADD [ShippingComID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblShippingCompany', N'ShippingComName') IS NULL ALTER TABLE [dbo].[TblShippingCompany] ADD [ShippingComName] nvarchar(250) NULL
 
@@ -6013,7 +5809,6 @@ IF OBJECT_ID(N'dbo.TblSilaBranchLocalCopy', N'U') IS NULL CREATE TABLE [dbo].[Tb
     [MachineName] nvarchar(250) NULL,
     [ProgramVersion] nvarchar(250) NULL,
     [ReconcileDiff] int NULL DEFAULT 0,
-    [ReconcileText] nvarchar(max) NULL,
     [ReconcileUtc] datetime2(0) NULL,
     [RegisteredUtc] datetime2(0) NULL,
     [ServerName] nvarchar(250) NULL)
@@ -6025,7 +5820,6 @@ IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'MachineKey') IS NULL ALTER TABLE 
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'MachineName') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [MachineName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'ProgramVersion') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [ProgramVersion] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'ReconcileDiff') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [ReconcileDiff] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'ReconcileText') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [ReconcileText] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'ReconcileUtc') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [ReconcileUtc] datetime2(0) NULL
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'RegisteredUtc') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [RegisteredUtc] datetime2(0) NULL
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'ServerName') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [ServerName] nvarchar(250) NULL
@@ -6045,12 +5839,10 @@ IF COL_LENGTH(N'dbo.TblSilaBranchSeedLink', N'SeedId') IS NULL ALTER TABLE [dbo]
 
 --[TblSlahiaDate]
 IF OBJECT_ID(N'dbo.TblSlahiaDate', N'U') IS NULL CREATE TABLE [dbo].[TblSlahiaDate] (
-    [Col5] nvarchar(250) NULL,
     [ItemID] bigint NULL DEFAULT 0,
     [SlahiaDate] date NULL,
     [SlahiaMelsavel] nvarchar(250) NULL,
     [StoreID] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblSlahiaDate', N'Col5') IS NULL ALTER TABLE [dbo].[TblSlahiaDate] ADD [Col5] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSlahiaDate', N'ItemID') IS NULL ALTER TABLE [dbo].[TblSlahiaDate] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSlahiaDate', N'SlahiaDate') IS NULL ALTER TABLE [dbo].[TblSlahiaDate] ADD [SlahiaDate] date NULL
 IF COL_LENGTH(N'dbo.TblSlahiaDate', N'SlahiaMelsavel') IS NULL ALTER TABLE [dbo].[TblSlahiaDate] ADD [SlahiaMelsavel] nvarchar(250) NULL
@@ -6061,46 +5853,22 @@ IF OBJECT_ID(N'dbo.TblStore', N'U') IS NULL CREATE TABLE [dbo].[TblStore] (
     [StoreID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [BranchID] bigint NULL DEFAULT 0,
     [FixedAssetID] bigint NULL DEFAULT 0,
-    [IncomingBaseQuantity] decimal(18,3) NULL DEFAULT 0,
-    [ItemID] bigint NULL DEFAULT 0,
-    [MatchScore] nvarchar(250) NULL,
-    [MovementLineCount] bigint NULL DEFAULT 0,
-    [Name] nvarchar(250) NULL,
     [NetPeriodBaseQuantity] decimal(18,3) NULL DEFAULT 0,
-    [Number] bigint NULL DEFAULT 0,
-    [OutgoingBaseQuantity] decimal(18,3) NULL DEFAULT 0,
-    [ParentName] nvarchar(250) NULL,
-    [ReorderLevel] bigint NULL DEFAULT 0,
-    [StoreBalance] decimal(18,3) NULL DEFAULT 0,
     [StoreName] nvarchar(250) NULL,
     [StoreTreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblStore', N'BranchID') IS NULL ALTER TABLE [dbo].[TblStore] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStore', N'FixedAssetID') IS NULL ALTER TABLE [dbo].[TblStore] ADD [FixedAssetID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblStore', N'IncomingBaseQuantity') IS NULL ALTER TABLE [dbo].[TblStore] ADD [IncomingBaseQuantity] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblStore', N'ItemID') IS NULL ALTER TABLE [dbo].[TblStore] ADD [ItemID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblStore', N'MatchScore') IS NULL ALTER TABLE [dbo].[TblStore] ADD [MatchScore] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblStore', N'MovementLineCount') IS NULL ALTER TABLE [dbo].[TblStore] ADD [MovementLineCount] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblStore', N'Name') IS NULL ALTER TABLE [dbo].[TblStore] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblStore', N'NetPeriodBaseQuantity') IS NULL ALTER TABLE [dbo].[TblStore] ADD [NetPeriodBaseQuantity] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblStore', N'Number') IS NULL ALTER TABLE [dbo].[TblStore] ADD [Number] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblStore', N'OutgoingBaseQuantity') IS NULL ALTER TABLE [dbo].[TblStore] ADD [OutgoingBaseQuantity] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblStore', N'ParentName') IS NULL ALTER TABLE [dbo].[TblStore] ADD [ParentName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblStore', N'ReorderLevel') IS NULL ALTER TABLE [dbo].[TblStore] ADD [ReorderLevel] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblStore', N'StoreBalance') IS NULL ALTER TABLE [dbo].[TblStore] ADD [StoreBalance] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStore', N'StoreName') IS NULL ALTER TABLE [dbo].[TblStore] ADD [StoreName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblStore', N'StoreTreeID') IS NULL ALTER TABLE [dbo].[TblStore] ADD [StoreTreeID] bigint NULL DEFAULT 0
 
 --[TblStoreItem]
 IF OBJECT_ID(N'dbo.TblStoreItem', N'U') IS NULL CREATE TABLE [dbo].[TblStoreItem] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ItemCost] decimal(21,6) NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
-    [Qty] decimal(18,3) NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0,
     [StoreMelsavel] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblStoreItem', N'ItemCost') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [ItemCost] decimal(21,6) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreItem', N'ItemID') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [ItemID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblStoreItem', N'Qty') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [Qty] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreItem', N'StoreID') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [StoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreItem', N'StoreMelsavel') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [StoreMelsavel] nvarchar(250) NULL
 
@@ -6318,9 +6086,6 @@ IF OBJECT_ID(N'dbo.TblTelegramBotUser', N'U') IS NULL CREATE TABLE [dbo].[TblTel
     [ChatId] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DisplayName] nvarchar(250) NULL,
-    [EditDate] date NULL,
-    [EditTime] time(7) NULL,
-    [EditUser] bigint NULL DEFAULT 0,
     [FirstSeenAt] datetime NULL,
     [LastLoginAt] datetime NULL,
     [SaveDate] date NULL,
@@ -6333,9 +6098,6 @@ IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'ApprovedByUser') IS NULL ALTER TABLE 
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'ChatId') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [ChatId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'Del') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'DisplayName') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [DisplayName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'EditDate') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [EditDate] date NULL
-IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'EditTime') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [EditTime] time(7) NULL
-IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'EditUser') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'FirstSeenAt') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [FirstSeenAt] datetime NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'LastLoginAt') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [LastLoginAt] datetime NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [SaveDate] date NULL
@@ -6461,7 +6223,6 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [TreeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AccountClass] nvarchar(250) NULL,
     [AccountClassManual] nvarchar(250) NULL,
-    [Amount] decimal(18,3) NULL DEFAULT 0,
     [CarColor] nvarchar(250) NULL,
     [CarCountry] nvarchar(250) NULL,
     [CardParentOverrideID] bigint NULL DEFAULT 0,
@@ -6476,7 +6237,6 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [ChShowInAllTreeCost] bit NULL DEFAULT 0,
     [ContCode] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
-    [DisplayName] nvarchar(250) NULL,
     [DocumentClassification] tinyint NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time NULL,
@@ -6498,22 +6258,14 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [FatoraID] bigint NULL DEFAULT 0,
     [HajezDocumentType] bigint NULL DEFAULT 0,
     [HajezID] bigint NULL DEFAULT 0,
-    [HasChildren] bit NULL DEFAULT 0,
     [HideTree] bit NULL DEFAULT 0,
     [IsDa] bit NULL DEFAULT 0,
     [IsMa] bit NULL DEFAULT 0,
     [MarbleWasteExpenseTreeID] bigint NULL DEFAULT 0,
-    [MatchScore] nvarchar(250) NULL,
     [MelsavelFirstDa] decimal(18,3) NULL DEFAULT 0,
     [MelsavelFirstMa] decimal(18,3) NULL DEFAULT 0,
-    [MetricValue] decimal(18,3) NULL DEFAULT 0,
     [MobileNo] nvarchar(250) NULL,
-    [MovementLines] nvarchar(250) NULL,
-    [Name] nvarchar(250) NULL,
-    [Number] bigint NULL DEFAULT 0,
     [ParentID] bigint NULL DEFAULT 0,
-    [ParentName] nvarchar(250) NULL,
-    [PayrollGroup] nvarchar(100) NULL,
     [RealCheckOutDate] datetime NULL,
     [RoomStatus] nvarchar(250) NULL,
     [SaveDate] date NULL,
@@ -6537,12 +6289,10 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [TreeNum] nvarchar(250) NULL,
     [TreeNumDoted] nvarchar(250) NULL,
     [TreeParentID] bigint NULL DEFAULT 0,
-    [TreeParentName] nvarchar(250) NULL,
     [TreeType] nvarchar(250) NULL,
     [WelvezoDriverTreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblTree', N'AccountClass') IS NULL ALTER TABLE [dbo].[TblTree] ADD [AccountClass] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'AccountClassManual') IS NULL ALTER TABLE [dbo].[TblTree] ADD [AccountClassManual] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTree', N'Amount') IS NULL ALTER TABLE [dbo].[TblTree] ADD [Amount] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'CarColor') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarColor] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'CarCountry') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarCountry] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'CardParentOverrideID') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CardParentOverrideID] bigint NULL DEFAULT 0
@@ -6557,7 +6307,6 @@ IF COL_LENGTH(N'dbo.TblTree', N'CheckOutDate') IS NULL ALTER TABLE [dbo].[TblTre
 IF COL_LENGTH(N'dbo.TblTree', N'ChShowInAllTreeCost') IS NULL ALTER TABLE [dbo].[TblTree] ADD [ChShowInAllTreeCost] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'ContCode') IS NULL ALTER TABLE [dbo].[TblTree] ADD [ContCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'Del') IS NULL ALTER TABLE [dbo].[TblTree] ADD [Del] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTree', N'DisplayName') IS NULL ALTER TABLE [dbo].[TblTree] ADD [DisplayName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblTree] ADD [DocumentClassification] tinyint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'EditDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblTree', N'EditTime') IS NULL ALTER TABLE [dbo].[TblTree] ADD [EditTime] time NULL
@@ -6579,22 +6328,14 @@ IF COL_LENGTH(N'dbo.TblTree', N'EmpPayrollGroup') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblTree', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblTree] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'HajezDocumentType') IS NULL ALTER TABLE [dbo].[TblTree] ADD [HajezDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'HajezID') IS NULL ALTER TABLE [dbo].[TblTree] ADD [HajezID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTree', N'HasChildren') IS NULL ALTER TABLE [dbo].[TblTree] ADD [HasChildren] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'HideTree') IS NULL ALTER TABLE [dbo].[TblTree] ADD [HideTree] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'IsDa') IS NULL ALTER TABLE [dbo].[TblTree] ADD [IsDa] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'IsMa') IS NULL ALTER TABLE [dbo].[TblTree] ADD [IsMa] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'MarbleWasteExpenseTreeID') IS NULL ALTER TABLE [dbo].[TblTree] ADD [MarbleWasteExpenseTreeID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTree', N'MatchScore') IS NULL ALTER TABLE [dbo].[TblTree] ADD [MatchScore] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'MelsavelFirstDa') IS NULL ALTER TABLE [dbo].[TblTree] ADD [MelsavelFirstDa] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'MelsavelFirstMa') IS NULL ALTER TABLE [dbo].[TblTree] ADD [MelsavelFirstMa] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTree', N'MetricValue') IS NULL ALTER TABLE [dbo].[TblTree] ADD [MetricValue] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'MobileNo') IS NULL ALTER TABLE [dbo].[TblTree] ADD [MobileNo] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTree', N'MovementLines') IS NULL ALTER TABLE [dbo].[TblTree] ADD [MovementLines] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTree', N'Name') IS NULL ALTER TABLE [dbo].[TblTree] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTree', N'Number') IS NULL ALTER TABLE [dbo].[TblTree] ADD [Number] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'ParentID') IS NULL ALTER TABLE [dbo].[TblTree] ADD [ParentID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTree', N'ParentName') IS NULL ALTER TABLE [dbo].[TblTree] ADD [ParentName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTree', N'PayrollGroup') IS NULL ALTER TABLE [dbo].[TblTree] ADD [PayrollGroup] nvarchar(100) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'RealCheckOutDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [RealCheckOutDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblTree', N'RoomStatus') IS NULL ALTER TABLE [dbo].[TblTree] ADD [RoomStatus] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [SaveDate] date NULL
@@ -6618,7 +6359,6 @@ IF COL_LENGTH(N'dbo.TblTree', N'TreeNote') IS NULL ALTER TABLE [dbo].[TblTree] A
 IF COL_LENGTH(N'dbo.TblTree', N'TreeNum') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeNum] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeNumDoted') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeNumDoted] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeParentID') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeParentID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTree', N'TreeParentName') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeParentName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeType') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'WelvezoDriverTreeID') IS NULL ALTER TABLE [dbo].[TblTree] ADD [WelvezoDriverTreeID] bigint NULL DEFAULT 0
 
@@ -6627,11 +6367,7 @@ IF OBJECT_ID(N'dbo.TblTreeCost', N'U') IS NULL CREATE TABLE [dbo].[TblTreeCost] 
     [TreeCostID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [HideTreeCost] bit NULL DEFAULT 0,
-    [MatchScore] nvarchar(250) NULL,
     [MobileNo] nvarchar(250) NULL,
-    [Name] nvarchar(250) NULL,
-    [Number] bigint NULL DEFAULT 0,
-    [ParentName] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -6640,7 +6376,6 @@ IF OBJECT_ID(N'dbo.TblTreeCost', N'U') IS NULL CREATE TABLE [dbo].[TblTreeCost] 
     [TreeGroup] nvarchar(250) NULL,
     [TreeID] bigint NULL DEFAULT 0,
     [TreeLevel] bigint NULL DEFAULT 0,
-    [TreeMelsavel] nvarchar(250) NULL,
     [TreeName] nvarchar(250) NULL,
     [TreeNote] nvarchar(max) NULL,
     [TreeNum] bigint NULL DEFAULT 0,
@@ -6649,11 +6384,7 @@ IF OBJECT_ID(N'dbo.TblTreeCost', N'U') IS NULL CREATE TABLE [dbo].[TblTreeCost] 
     [TreeType] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblTreeCost', N'Del') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeCost', N'HideTreeCost') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [HideTreeCost] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTreeCost', N'MatchScore') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [MatchScore] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'MobileNo') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [MobileNo] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTreeCost', N'Name') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTreeCost', N'Number') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [Number] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTreeCost', N'ParentName') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [ParentName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -6662,7 +6393,6 @@ IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeCostNo') IS NULL ALTER TABLE [dbo].[TblT
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeGroup') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeGroup] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeID') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeLevel') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeLevel] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeMelsavel') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeMelsavel] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeName') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeNote') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeNum') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeNum] bigint NULL DEFAULT 0
@@ -6778,34 +6508,16 @@ IF COL_LENGTH(N'dbo.TblTreeStatic', N'TreeID_TotalShra') IS NULL ALTER TABLE [db
 --[TblUnity]
 IF OBJECT_ID(N'dbo.TblUnity', N'U') IS NULL CREATE TABLE [dbo].[TblUnity] (
     [UnitID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Aladad] nvarchar(250) NULL,
     [DocumentDateTaslem] nvarchar(250) NULL,
-    [DocumentNo] nvarchar(200) NULL,
     [EstehqaqDate] datetime NULL,
-    [Factor] decimal(18,3) NULL DEFAULT 0,
-    [IsDefault] bit NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
-    [ItemMelsavel] nvarchar(250) NULL,
-    [Position] nvarchar(250) NULL,
-    [Price] decimal(18,3) NULL DEFAULT 0,
-    [QaidID] bigint NULL DEFAULT 0,
-    [UnitCount] bigint NULL DEFAULT 0,
     [UnitDefult] bigint NULL DEFAULT 0,
     [UnitKmia] decimal(18,3) NULL DEFAULT 0,
     [UnitName] nvarchar(max) NULL,
     [UnitSar] decimal(18,3) NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblUnity', N'Aladad') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [Aladad] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblUnity', N'DocumentDateTaslem') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [DocumentDateTaslem] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblUnity', N'DocumentNo') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [DocumentNo] nvarchar(200) NULL
 IF COL_LENGTH(N'dbo.TblUnity', N'EstehqaqDate') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [EstehqaqDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblUnity', N'Factor') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [Factor] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblUnity', N'IsDefault') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [IsDefault] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'ItemID') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [ItemID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblUnity', N'ItemMelsavel') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [ItemMelsavel] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblUnity', N'Position') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [Position] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblUnity', N'Price') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [Price] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblUnity', N'QaidID') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [QaidID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblUnity', N'UnitCount') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitCount] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'UnitDefult') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitDefult] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'UnitKmia') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitKmia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'UnitName') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitName] nvarchar(max) NULL
@@ -6816,19 +6528,15 @@ IF OBJECT_ID(N'dbo.TblUser', N'U') IS NULL CREATE TABLE [dbo].[TblUser] (
     [UserNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AlkhasmNisba] nvarchar(250) NULL,
     [AlkhasmType] int NULL DEFAULT 0,
-    [Allowed] bit NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CardKhazenaID] bigint NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
     [EndSession] int NULL DEFAULT 0,
     [GroupNo] bigint NULL DEFAULT 0,
-    [HomeBranchID] bigint NULL DEFAULT 0,
     [IsDoctor] bit NULL DEFAULT 0,
     [IsShiftEmployee] int NULL DEFAULT 0,
     [KhazenaID] bigint NULL DEFAULT 0,
-    [MaxDiscountPercent] decimal(18,3) NULL DEFAULT 0,
     [PaletteName] nvarchar(250) NULL,
-    [PermissionInstanceID] uniqueidentifier NULL,
     [PrincipalID] bigint NULL DEFAULT 0,
     [PrincipalType] bigint NULL DEFAULT 0,
     [ResourceKey] nvarchar(250) NULL,
@@ -6837,23 +6545,18 @@ IF OBJECT_ID(N'dbo.TblUser', N'U') IS NULL CREATE TABLE [dbo].[TblUser] (
     [TreeCostID] bigint NULL DEFAULT 0,
     [UserName] nvarchar(250) NULL,
     [UserPassword] nvarchar(250) NULL,
-    [UserSarType] bigint NULL DEFAULT 0,
     [UserSingPath] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblUser', N'AlkhasmNisba') IS NULL ALTER TABLE [dbo].[TblUser] ADD [AlkhasmNisba] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblUser', N'AlkhasmType') IS NULL ALTER TABLE [dbo].[TblUser] ADD [AlkhasmType] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblUser', N'Allowed') IS NULL ALTER TABLE [dbo].[TblUser] ADD [Allowed] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'BranchID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'CardKhazenaID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [CardKhazenaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'DocNo') IS NULL ALTER TABLE [dbo].[TblUser] ADD [DocNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'EndSession') IS NULL ALTER TABLE [dbo].[TblUser] ADD [EndSession] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'GroupNo') IS NULL ALTER TABLE [dbo].[TblUser] ADD [GroupNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblUser', N'HomeBranchID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [HomeBranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'IsDoctor') IS NULL ALTER TABLE [dbo].[TblUser] ADD [IsDoctor] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'IsShiftEmployee') IS NULL ALTER TABLE [dbo].[TblUser] ADD [IsShiftEmployee] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'KhazenaID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [KhazenaID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblUser', N'MaxDiscountPercent') IS NULL ALTER TABLE [dbo].[TblUser] ADD [MaxDiscountPercent] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'PaletteName') IS NULL ALTER TABLE [dbo].[TblUser] ADD [PaletteName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblUser', N'PermissionInstanceID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [PermissionInstanceID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblUser', N'PrincipalID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [PrincipalID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'PrincipalType') IS NULL ALTER TABLE [dbo].[TblUser] ADD [PrincipalType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'ResourceKey') IS NULL ALTER TABLE [dbo].[TblUser] ADD [ResourceKey] nvarchar(250) NULL
@@ -6862,7 +6565,6 @@ IF COL_LENGTH(N'dbo.TblUser', N'StoreID') IS NULL ALTER TABLE [dbo].[TblUser] AD
 IF COL_LENGTH(N'dbo.TblUser', N'TreeCostID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [TreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'UserName') IS NULL ALTER TABLE [dbo].[TblUser] ADD [UserName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblUser', N'UserPassword') IS NULL ALTER TABLE [dbo].[TblUser] ADD [UserPassword] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblUser', N'UserSarType') IS NULL ALTER TABLE [dbo].[TblUser] ADD [UserSarType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'UserSingPath') IS NULL ALTER TABLE [dbo].[TblUser] ADD [UserSingPath] nvarchar(250) NULL
 
 --[TblUserActiveSession]
@@ -7031,13 +6733,11 @@ IF OBJECT_ID(N'dbo.TblVelratoBranchSeedTouch', N'U') IS NULL CREATE TABLE [dbo].
     [Action] char(1) NULL,
     [BeforePrint] char(64) NULL,
     [Family] nvarchar(250) NULL,
-    [HeaderKey] bigint NULL DEFAULT 0,
-    [UserNo] bigint NULL DEFAULT 0)
+    [HeaderKey] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblVelratoBranchSeedTouch', N'Action') IS NULL ALTER TABLE [dbo].[TblVelratoBranchSeedTouch] ADD [Action] char(1) NULL
 IF COL_LENGTH(N'dbo.TblVelratoBranchSeedTouch', N'BeforePrint') IS NULL ALTER TABLE [dbo].[TblVelratoBranchSeedTouch] ADD [BeforePrint] char(64) NULL
 IF COL_LENGTH(N'dbo.TblVelratoBranchSeedTouch', N'Family') IS NULL ALTER TABLE [dbo].[TblVelratoBranchSeedTouch] ADD [Family] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoBranchSeedTouch', N'HeaderKey') IS NULL ALTER TABLE [dbo].[TblVelratoBranchSeedTouch] ADD [HeaderKey] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblVelratoBranchSeedTouch', N'UserNo') IS NULL ALTER TABLE [dbo].[TblVelratoBranchSeedTouch] ADD [UserNo] bigint NULL DEFAULT 0
 
 --[TblVelratoBranchServer]
 IF OBJECT_ID(N'dbo.TblVelratoBranchServer', N'U') IS NULL CREATE TABLE [dbo].[TblVelratoBranchServer] (
@@ -7256,7 +6956,6 @@ IF OBJECT_ID(N'dbo.TblWhatsAppAutomationRule', N'U') IS NULL CREATE TABLE [dbo].
     [IsEnabled] bit NULL DEFAULT 0,
     [RuleCode] nvarchar(250) NULL,
     [TemplateCode] nvarchar(250) NULL,
-    [TemplateId] bigint NULL DEFAULT 0,
     [TriggerCode] nvarchar(250) NULL,
     [UpdatedAtUtc] datetime NULL,
     [UpdatedByUser] nvarchar(250) NULL)
@@ -7264,7 +6963,6 @@ IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'CreatedByUser') IS NULL ALTER 
 IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'IsEnabled') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [IsEnabled] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'RuleCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [RuleCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'TemplateCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [TemplateCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'TemplateId') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [TemplateId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'TriggerCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [TriggerCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'UpdatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [UpdatedAtUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'UpdatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [UpdatedByUser] nvarchar(250) NULL
@@ -7924,7 +7622,6 @@ IF OBJECT_ID(N'dbo.TblSecurity', N'U') IS NULL CREATE TABLE [dbo].[TblSecurity] 
     [FatoraType] int NULL DEFAULT 0,
     [GroupName] nvarchar(250) NULL,
     [HideFatoraDetails] bit NULL DEFAULT 0,
-    [PermissionInstanceID] uniqueidentifier NULL,
     [RibbonPage_GarmetraAmal] bit NULL DEFAULT 0,
     [RibbonPageAlEsalat] bit NULL DEFAULT 0,
     [RibbonPageAlmakhzon] bit NULL DEFAULT 0,
@@ -8198,7 +7895,6 @@ IF COL_LENGTH(N'dbo.TblSecurity', N'CurrAlkhasmNisba') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblSecurity', N'FatoraType') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [FatoraType] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'GroupName') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [GroupName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSecurity', N'HideFatoraDetails') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [HideFatoraDetails] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSecurity', N'PermissionInstanceID') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [PermissionInstanceID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPage_GarmetraAmal') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPage_GarmetraAmal] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageAlEsalat') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageAlEsalat] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'RibbonPageAlmakhzon') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [RibbonPageAlmakhzon] bit NULL DEFAULT 0

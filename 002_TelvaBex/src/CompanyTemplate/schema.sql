@@ -141,7 +141,6 @@ CREATE TABLE [dbo].[TblBarcode] (
     [Altol] nvarchar(250) NULL,
     [BarcodeSale] bit NULL DEFAULT 0,
     [BarcodeUnitID] bit NULL DEFAULT 0,
-    [Code] nvarchar(250) NULL,
     [ItemBarcode] nvarchar(250) NULL,
     [ItemID] bigint NULL DEFAULT 0,
     [SubPackCode] nvarchar(250) NULL
@@ -175,9 +174,6 @@ CREATE TABLE [dbo].[TblBranch] (
     [HideBranch] bit NULL DEFAULT 0,
     [InterBranchTreeID] bigint NULL DEFAULT 0,
     [IsMainBranch] bit NULL DEFAULT 0,
-    [Name] nvarchar(250) NULL,
-    [Number] bigint NULL DEFAULT 0,
-    [ParentName] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0
@@ -454,18 +450,12 @@ GO
 CREATE TABLE [dbo].[TblCurrency] (
     [CurrID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [CurrCost] decimal(18,3) NULL DEFAULT 0,
-    [Currda] nvarchar(250) NULL,
     [Currency] nvarchar(250) NULL,
-    [Currma] nvarchar(250) NULL,
     [CurrMelsavel] nvarchar(250) NULL,
     [CurrName] nvarchar(250) NULL,
     [CurrNo] bigint NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
-    [MatchScore] nvarchar(250) NULL,
-    [Name] nvarchar(250) NULL,
-    [Number] bigint NULL DEFAULT 0,
-    [ParentName] nvarchar(250) NULL,
     [Sheet_EsalCurrID] bigint NULL DEFAULT 0
 )
 GO
@@ -621,7 +611,6 @@ GO
 
 CREATE TABLE [dbo].[TblDocType] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Del] int NULL DEFAULT 0,
     [DocType] bigint NULL DEFAULT 0
 )
 GO
@@ -754,7 +743,6 @@ CREATE TABLE [dbo].[TblEsal] (
     [EsalPrinted] nvarchar(250) NULL,
     [EsalSarfTypeWelvezoDriver] decimal(18,3) NULL DEFAULT 0,
     [EsalSarfWelvezoDriver] decimal(18,3) NULL DEFAULT 0,
-    [Family] nvarchar(250) NULL,
     [FatoraID] bigint NULL DEFAULT 0,
     [FatoraMasrofID] bigint NULL DEFAULT 0,
     [FatoraType] bigint NULL DEFAULT 0,
@@ -763,8 +751,6 @@ CREATE TABLE [dbo].[TblEsal] (
     [ItemID] bigint NULL DEFAULT 0,
     [KeyId] bigint NULL DEFAULT 0,
     [OfflineRef] nvarchar(250) NULL,
-    [OldDa] nvarchar(250) NULL,
-    [OldMa] nvarchar(250) NULL,
     [ProjectID] bigint NULL DEFAULT 0,
     [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidID] bigint NULL DEFAULT 0,
@@ -836,7 +822,6 @@ CREATE TABLE [dbo].[TblFatora] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [BillState] bigint NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
-    [BranchKey] nvarchar(250) NULL,
     [CheckInDate] bit NULL DEFAULT 0,
     [CheckOutDate] bit NULL DEFAULT 0,
     [CompanyID] bigint NULL DEFAULT 0,
@@ -852,8 +837,6 @@ CREATE TABLE [dbo].[TblFatora] (
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
-    [Discount] decimal(18,3) NULL DEFAULT 0,
-    [Docs] nvarchar(250) NULL,
     [DocumentClassification] tinyint NULL DEFAULT 0,
     [DocumentDate] datetime NULL,
     [DocumentDateSadad] nvarchar(250) NULL,
@@ -870,7 +853,6 @@ CREATE TABLE [dbo].[TblFatora] (
     [EstelamType] bigint NULL DEFAULT 0,
     [ExpectedDate] datetime NULL,
     [ExpenseAllocationMode] bigint NULL DEFAULT 0,
-    [Family] nvarchar(250) NULL,
     [FatoraAlbaqy] nvarchar(250) NULL,
     [FatoraAlkhasm] nvarchar(250) NULL,
     [FatoraAlmadfo] nvarchar(250) NULL,
@@ -900,21 +882,17 @@ CREATE TABLE [dbo].[TblFatora] (
     [HajezDocumentType] bigint NULL DEFAULT 0,
     [HajezID] bigint NULL DEFAULT 0,
     [HasMarbleDetails] bit NULL DEFAULT 0,
-    [HeaderStoreID] bigint NULL DEFAULT 0,
     [KeyId] bigint NULL DEFAULT 0,
     [ManufacturingBatchVersion] nvarchar(250) NULL,
-    [Net] nvarchar(250) NULL,
     [Note] nvarchar(max) NULL,
     [OfflineRef] nvarchar(250) NULL,
     [OrderClosedBy] nvarchar(250) NULL,
     [OrderPathID] bigint NULL DEFAULT 0,
     [OrderState] bigint NULL DEFAULT 0,
-    [Paid] decimal(18,3) NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
     [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidID] bigint NULL DEFAULT 0,
     [RealCheckOutDate] datetime NULL,
-    [Remaining] nvarchar(250) NULL,
     [RolloverID] bigint NULL DEFAULT 0,
     [RoomID] bigint NULL DEFAULT 0,
     [RoomStatus] nvarchar(250) NULL,
@@ -922,13 +900,11 @@ CREATE TABLE [dbo].[TblFatora] (
     [SaveTime] time NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [Sheet] nvarchar(250) NULL,
-    [SheetID] bigint NULL DEFAULT 0,
     [ShiftID] bigint NULL DEFAULT 0,
     [ShippingComID] bigint NULL DEFAULT 0,
     [SourcePrescriptionID] bigint NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0,
     [ToStoreID] bigint NULL DEFAULT 0,
-    [Total] decimal(18,3) NULL DEFAULT 0,
     [ToTreeCostID] bigint NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0,
@@ -936,10 +912,7 @@ CREATE TABLE [dbo].[TblFatora] (
     [TreeID_Card] bigint NULL DEFAULT 0,
     [TreeID_Khazena] bigint NULL DEFAULT 0,
     [TreeID_Mandob] bigint NULL DEFAULT 0,
-    [UserNo] bigint NULL DEFAULT 0,
-    [VarianceAwaiting] nvarchar(250) NULL,
-    [Wait] nvarchar(250) NULL,
-    [Waiting] nvarchar(250) NULL
+    [VarianceAwaiting] nvarchar(250) NULL
 )
 GO
 
@@ -960,7 +933,6 @@ GO
 
 CREATE TABLE [dbo].[TblFatoraExpense] (
     [ExpenseID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Credit] decimal(18,3) NULL DEFAULT 0,
     [CurrCredit] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
@@ -985,7 +957,6 @@ CREATE TABLE [dbo].[TblFatoraHaraka] (
     [Almadfo] nvarchar(250) NULL,
     [AltahmelQema] nvarchar(250) NULL,
     [Altol] nvarchar(250) NULL,
-    [BarcodeID] bit NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CarIDNo] nvarchar(250) NULL,
     [CostAllocationPercent] decimal(18,3) NULL DEFAULT 0,
@@ -997,9 +968,6 @@ CREATE TABLE [dbo].[TblFatoraHaraka] (
     [CysarexBarcodeID] nvarchar(250) NULL,
     [DocNo] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
-    [DocumentWait] int NULL DEFAULT 0,
-    [EditDate] date NULL,
-    [EditTime] time(7) NULL,
     [EiadaNo] bigint NULL DEFAULT 0,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
     [ExpectedDate] datetime NULL,
@@ -1037,10 +1005,8 @@ CREATE TABLE [dbo].[TblFatoraHaraka] (
     [Printed] nvarchar(250) NULL,
     [ProjectID] bigint NULL DEFAULT 0,
     [ProjectItemID] bigint NULL DEFAULT 0,
-    [QaidID] bigint NULL DEFAULT 0,
     [RecNote] nvarchar(max) NULL,
     [Sar] decimal(18,3) NULL DEFAULT 0,
-    [SaveUser] bigint NULL DEFAULT 0,
     [SilaLineOrder] bigint NULL DEFAULT 0,
     [SlahiaDate] date NULL,
     [StoreID] bigint NULL DEFAULT 0,
@@ -1088,7 +1054,6 @@ CREATE TABLE [dbo].[TblFinancialTxn] (
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
-    [Family] nvarchar(250) NULL,
     [FinancialTxnID] bigint NULL DEFAULT 0,
     [HeaderTreeCostID] bigint NULL DEFAULT 0,
     [HeaderTreeID] bigint NULL DEFAULT 0,
@@ -1146,7 +1111,6 @@ CREATE TABLE [dbo].[TblGarmetraAmal] (
     [OrderFatoraID] bigint NULL DEFAULT 0,
     [OrderSheetID] bigint NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
-    [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidID_GarmetraAmalClose] bigint NULL DEFAULT 0,
     [QaidID_GarmetraAmalCost] bigint NULL DEFAULT 0,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -1195,7 +1159,6 @@ CREATE TABLE [dbo].[TblGeneralArchiveFolder] (
 GO
 
 CREATE TABLE [dbo].[TblGroupAndSheet] (
-    [DocumentType] bigint NULL DEFAULT 0,
     [GroupNo] bigint NULL DEFAULT 0,
     [SheetID] bigint NULL DEFAULT 0
 )
@@ -1255,7 +1218,6 @@ CREATE TABLE [dbo].[TblInventoryEffectiveMovementLink] (
     [OriginDocumentType] bigint NULL DEFAULT 0,
     [OriginFatoraID] bigint NULL DEFAULT 0,
     [RecordedBy] nvarchar(250) NULL,
-    [SheetID] bigint NULL DEFAULT 0,
     [SourceDocumentType] bigint NULL DEFAULT 0,
     [SourceFatoraID] bigint NULL DEFAULT 0,
     [SourceJardSessionLineID] bigint NULL DEFAULT 0,
@@ -1331,8 +1293,6 @@ GO
 CREATE TABLE [dbo].[TblItem] (
     [ItemID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Attribute] nvarchar(250) NULL,
-    [Balance] decimal(18,3) NULL DEFAULT 0,
-    [Bytes] varbinary(max) NULL,
     [CarHajez] nvarchar(250) NULL,
     [CarHajezDate] datetime NULL,
     [CarHajezName] nvarchar(250) NULL,
@@ -1344,8 +1304,6 @@ CREATE TABLE [dbo].[TblItem] (
     [CarStoreDate] datetime NULL,
     [CarStoreName] nvarchar(250) NULL,
     [CarYearMade] nvarchar(250) NULL,
-    [CategoryID] bigint NULL DEFAULT 0,
-    [Col5] nvarchar(250) NULL,
     [CollapsedName] nvarchar(250) NULL,
     [DefultItemBarcode] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
@@ -1362,7 +1320,6 @@ CREATE TABLE [dbo].[TblItem] (
     [IsMorajaa] bit NULL DEFAULT 0,
     [IsRoom] bit NULL DEFAULT 0,
     [ItemAlwasf] nvarchar(max) NULL,
-    [ItemBarcode] nvarchar(250) NULL,
     [ItemBarPrinter] nvarchar(250) NULL,
     [ItemCost] decimal(21,6) NULL DEFAULT 0,
     [ItemCurrID] bigint NULL DEFAULT 0,
@@ -1401,9 +1358,6 @@ CREATE TABLE [dbo].[TblItem] (
     [MontajColor3] nvarchar(250) NULL,
     [MontajColor4] nvarchar(250) NULL,
     [MontajColor5] nvarchar(250) NULL,
-    [Name] nvarchar(250) NULL,
-    [Number] bigint NULL DEFAULT 0,
-    [ParentName] nvarchar(250) NULL,
     [RoomCareType] bigint NULL DEFAULT 0,
     [RoomCount] bigint NULL DEFAULT 0,
     [RoomFloor] nvarchar(250) NULL,
@@ -1411,11 +1365,7 @@ CREATE TABLE [dbo].[TblItem] (
     [RoomStatus] nvarchar(250) NULL,
     [RoomType] bigint NULL DEFAULT 0,
     [SmartDeviceID] bigint NULL DEFAULT 0,
-    [SortOrder] int NULL DEFAULT 0,
-    [Stock] nvarchar(250) NULL,
-    [TreeID] bigint NULL DEFAULT 0,
-    [UnitID] bigint NULL DEFAULT 0,
-    [Value] decimal(18,3) NULL DEFAULT 0
+    [Stock] nvarchar(250) NULL
 )
 GO
 
@@ -1505,7 +1455,6 @@ CREATE TABLE [dbo].[TblKhedma] (
     [PayMethod] nvarchar(250) NULL,
     [Prescription] nvarchar(250) NULL,
     [QaidID] bigint NULL DEFAULT 0,
-    [RequestedDate] datetime NULL,
     [RoomChargeEnterNo] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -1572,7 +1521,6 @@ CREATE TABLE [dbo].[TblLabDeviceMessage] (
     [MessageControlID] bigint NULL DEFAULT 0,
     [MessageType] bigint NULL DEFAULT 0,
     [ParsedAt] datetime NULL,
-    [Preview] nvarchar(250) NULL,
     [ProcessingID] bigint NULL DEFAULT 0,
     [RawHash] nvarchar(250) NULL,
     [RawText] nvarchar(max) NULL,
@@ -1621,13 +1569,11 @@ CREATE TABLE [dbo].[TblLabExternalRequest] (
     [EiadaNo] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [PostedQaidID] bigint NULL DEFAULT 0,
-    [RequestedDate] datetime NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [Sex] nvarchar(250) NULL,
     [SickNo] bigint NULL DEFAULT 0,
-    [SourceEncounterID] bigint NULL DEFAULT 0,
     [SupplierTreeID] bigint NULL DEFAULT 0
 )
 GO
@@ -1653,8 +1599,7 @@ CREATE TABLE [dbo].[TblLabInstrument] (
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
-    [SerialNumber] nvarchar(250) NULL,
-    [TotalCount] bigint NULL DEFAULT 0
+    [SerialNumber] nvarchar(250) NULL
 )
 GO
 
@@ -1678,8 +1623,7 @@ CREATE TABLE [dbo].[TblLabNormalValue] (
     [EiadaNo] bigint NULL DEFAULT 0,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
-    [LabMahlolNo] bigint NULL DEFAULT 0,
-    [LabNormalValue] decimal(18,3) NULL DEFAULT 0
+    [LabMahlolNo] bigint NULL DEFAULT 0
 )
 GO
 
@@ -1865,21 +1809,15 @@ CREATE TABLE [dbo].[TblLabResultTemplateField] (
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
-    [EiadaName] nvarchar(250) NULL,
-    [ExamNo] bigint NULL DEFAULT 0,
     [FieldKey] nvarchar(250) NULL,
     [FieldKind] nvarchar(250) NULL,
     [FieldLabel] nvarchar(250) NULL,
-    [FieldNames] nvarchar(250) NULL,
     [GroupName] nvarchar(250) NULL,
     [IsRequired] bit NULL DEFAULT 0,
-    [ItemCode] nvarchar(250) NULL,
-    [OldName] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [TemplateID] bigint NULL DEFAULT 0,
-    [TemplateTitle] nvarchar(250) NULL,
     [UnitLabel] nvarchar(250) NULL
 )
 GO
@@ -2046,7 +1984,6 @@ GO
 
 CREATE TABLE [dbo].[TblMainDeviceClaim] (
     [ClaimedUtc] datetime NULL,
-    [DbNow] nvarchar(250) NULL,
     [DeviceFingerprint] nvarchar(250) NULL,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
@@ -2062,7 +1999,6 @@ CREATE TABLE [dbo].[TblMainDeviceClaim] (
     [SaveDate] date NULL,
     [SaveTime] time(0) NULL,
     [ServiceVersion] nvarchar(250) NULL,
-    [TableReady] bit NULL DEFAULT 0,
     [TakeoverRequestedBy] nvarchar(250) NULL,
     [TakeoverRequestedUtc] datetime NULL,
     [WorkersJson] nvarchar(max) NULL
@@ -2087,10 +2023,8 @@ CREATE TABLE [dbo].[TblManufacturingBatchContribution] (
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [OutputLineID] bigint NULL DEFAULT 0,
-    [Quantity] decimal(18,3) NULL DEFAULT 0,
     [RawLineID] bigint NULL DEFAULT 0,
-    [RecipeLineID] bigint NULL DEFAULT 0,
-    [RecipeQuantity] decimal(18,3) NULL DEFAULT 0
+    [RecipeLineID] bigint NULL DEFAULT 0
 )
 GO
 
@@ -2210,9 +2144,6 @@ CREATE TABLE [dbo].[TblMarbleCutWage] (
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
-    [EditDate] date NULL,
-    [EditTime] time(7) NULL,
-    [EditUser] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [GroupID] bigint NULL DEFAULT 0,
     [ItemNisbaID] bigint NULL DEFAULT 0,
@@ -2220,7 +2151,6 @@ CREATE TABLE [dbo].[TblMarbleCutWage] (
     [NetMaterialCurrency] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
-    [SaveUser] bigint NULL DEFAULT 0,
     [TechnicianName] nvarchar(250) NULL,
     [TechnicianTreeID] bigint NULL DEFAULT 0,
     [WageBase] nvarchar(250) NULL,
@@ -2243,7 +2173,6 @@ CREATE TABLE [dbo].[TblMarbleDailyWage] (
     [JournalDocumentID] bigint NULL DEFAULT 0,
     [JournalSheetID] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
-    [Owned] nvarchar(250) NULL,
     [QaidID] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -2282,7 +2211,6 @@ CREATE TABLE [dbo].[TblMarbleGroup] (
 GO
 
 CREATE TABLE [dbo].[TblMarbleOperation] (
-    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Category] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
@@ -2293,11 +2221,9 @@ CREATE TABLE [dbo].[TblMarbleOperation] (
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
-    [FatoraHarakaID] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [GroupID] bigint NULL DEFAULT 0,
     [InvoiceLineID] bigint NULL DEFAULT 0,
-    [ItemNisbaID] bigint NULL DEFAULT 0,
     [ManualSalesQuantity] decimal(18,3) NULL DEFAULT 0,
     [ManualWageQuantity] decimal(18,3) NULL DEFAULT 0,
     [NetServiceCurrency] nvarchar(250) NULL,
@@ -2564,7 +2490,6 @@ CREATE TABLE [dbo].[TblMedicalSpecialtyModule] (
 GO
 
 CREATE TABLE [dbo].[TblMedicalTextTemplate] (
-    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
@@ -2747,9 +2672,7 @@ CREATE TABLE [dbo].[TblPatientProblemList] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [CurrentTreatment] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
-    [LastReviewDate] datetime NULL,
     [Notes] nvarchar(max) NULL,
-    [OnsetDate] datetime NULL,
     [ProblemName] nvarchar(250) NULL,
     [Severity] varchar(20) NULL,
     [SickNo] bigint NULL DEFAULT 0,
@@ -2785,7 +2708,6 @@ CREATE TABLE [dbo].[TblPresFrquency] (
 GO
 
 CREATE TABLE [dbo].[TblPresName] (
-    [Del] int NULL DEFAULT 0,
     [MedicationId] bigint NULL DEFAULT 0,
     [MedicationName] nvarchar(250) NULL
 )
@@ -2904,12 +2826,12 @@ CREATE TABLE [dbo].[TblProgSetting] (
     [CompanyMessage] nvarchar(max) NULL,
     [CostAsSarShra] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
-    [DecimalsAmount] decimal(18,3) NULL DEFAULT 0,
-    [DecimalsCost] decimal(18,3) NULL DEFAULT 0,
-    [DecimalsPercent] decimal(18,3) NULL DEFAULT 0,
-    [DecimalsPrice] decimal(18,3) NULL DEFAULT 0,
-    [DecimalsQuantity] decimal(18,3) NULL DEFAULT 0,
-    [DecimalsRate] decimal(18,3) NULL DEFAULT 0,
+    [DecimalsAmount] tinyint NULL,
+    [DecimalsCost] tinyint NULL,
+    [DecimalsPercent] tinyint NULL,
+    [DecimalsPrice] tinyint NULL,
+    [DecimalsQuantity] tinyint NULL,
+    [DecimalsRate] tinyint NULL,
     [defult_curr] nvarchar(250) NULL,
     [DefultUnity] int NULL DEFAULT 0,
     [DeskSlimmingEnabled] bit NULL DEFAULT 0,
@@ -3046,9 +2968,6 @@ CREATE TABLE [dbo].[TblProject] (
     [EditUser] bigint NULL DEFAULT 0,
     [EstimatedCost] decimal(18,3) NULL DEFAULT 0,
     [HideProject] bit NULL DEFAULT 0,
-    [Name] nvarchar(250) NULL,
-    [Number] bigint NULL DEFAULT 0,
-    [ParentName] nvarchar(250) NULL,
     [ProjectDetails] nvarchar(max) NULL,
     [ProjectName] nvarchar(250) NULL,
     [ProjectNo] bigint NULL DEFAULT 0,
@@ -3070,13 +2989,11 @@ CREATE TABLE [dbo].[TblProjectItem] (
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [HideItem] bit NULL DEFAULT 0,
-    [ItemCount] int NULL DEFAULT 0,
     [ItemName] nvarchar(max) NULL,
     [ItemNo] bigint NULL DEFAULT 0,
     [LastAlertThreshold] nvarchar(250) NULL,
     [Note] nvarchar(max) NULL,
     [PlannedCost] decimal(18,3) NULL DEFAULT 0,
-    [PlannedTotal] decimal(18,3) NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -3119,19 +3036,14 @@ GO
 
 CREATE TABLE [dbo].[TblQaid] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Amount] decimal(18,3) NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
-    [CDa] nvarchar(250) NULL,
-    [CMa] nvarchar(250) NULL,
-    [Credit] decimal(18,3) NULL DEFAULT 0,
     [Curr] nvarchar(250) NULL,
     [CurrCost] decimal(18,3) NULL DEFAULT 0,
-    [CurrDa] nvarchar(250) NULL,
+    [CurrDa] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
-    [CurrMa] nvarchar(250) NULL,
+    [CurrMa] decimal(18,3) NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
-    [da] nvarchar(250) NULL,
-    [Debit] decimal(18,3) NULL DEFAULT 0,
+    [da] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
     [DocumentID] bigint NULL DEFAULT 0,
@@ -3139,18 +3051,15 @@ CREATE TABLE [dbo].[TblQaid] (
     [DocumentWait] int NULL DEFAULT 0,
     [EiadaNo] bigint NULL DEFAULT 0,
     [EnterNo] bigint NULL DEFAULT 0,
-    [ForeignLines] nvarchar(250) NULL,
     [GarmetraAmalHarakaType] bigint NULL DEFAULT 0,
     [GarmetraAmalID] bigint NULL DEFAULT 0,
-    [LineCount] bigint NULL DEFAULT 0,
     [LineDate] datetime NULL,
-    [ma] nvarchar(250) NULL,
+    [ma] decimal(18,3) NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [ProjectID] bigint NULL DEFAULT 0,
     [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidID] bigint NULL DEFAULT 0,
     [RecNote] nvarchar(max) NULL,
-    [Score] nvarchar(250) NULL,
     [SetPoint] nvarchar(250) NULL,
     [SetPointNote] nvarchar(max) NULL,
     [SickNo] bigint NULL DEFAULT 0,
@@ -3176,7 +3085,6 @@ CREATE TABLE [dbo].[TblQaidNo] (
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
-    [Family] nvarchar(250) NULL,
     [IsQaidFirst] bit NULL DEFAULT 0,
     [IsQaidLast] bigint NULL DEFAULT 0,
     [KeyId] bigint NULL DEFAULT 0,
@@ -3544,7 +3452,6 @@ CREATE TABLE [dbo].[TblSecurity] (
     [FatoraType] int NULL DEFAULT 0,
     [GroupName] nvarchar(250) NULL,
     [HideFatoraDetails] bit NULL DEFAULT 0,
-    [PermissionInstanceID] uniqueidentifier NULL,
     [RibbonPage_GarmetraAmal] bit NULL DEFAULT 0,
     [RibbonPageAlEsalat] bit NULL DEFAULT 0,
     [RibbonPageAlmakhzon] bit NULL DEFAULT 0,
@@ -3655,13 +3562,9 @@ CREATE TABLE [dbo].[TblSheet] (
     [ID] bigint NULL DEFAULT 0,
     [IsMainBranch] bit NULL DEFAULT 0,
     [KhazenaID] bigint NULL DEFAULT 0,
-    [KmiaPay] nvarchar(250) NULL,
-    [KmiaShra] nvarchar(250) NULL,
     [LoanTo] nvarchar(250) NULL,
     [LoanUtc] datetime NULL,
-    [Name] nvarchar(250) NULL,
     [NextNumber] bigint NULL DEFAULT 0,
-    [Number] bigint NULL DEFAULT 0,
     [NumberPadding] nvarchar(250) NULL,
     [NumberPrefix] nvarchar(250) NULL,
     [NumberYear] int NULL DEFAULT 0,
@@ -3669,16 +3572,11 @@ CREATE TABLE [dbo].[TblSheet] (
     [OpeningBank] decimal(18,3) NULL DEFAULT 0,
     [OpeningCash] decimal(18,3) NULL DEFAULT 0,
     [OrderWorkflow] nvarchar(250) NULL,
-    [OutputStoreID] bigint NULL DEFAULT 0,
     [Padding] nvarchar(250) NULL,
-    [PaperType] bigint NULL DEFAULT 0,
-    [Prefix] nvarchar(250) NULL,
-    [PrintFatoraTaslem] nvarchar(250) NULL,
     [QaidCurrID] bigint NULL DEFAULT 0,
     [QaidDocumentSing] nvarchar(250) NULL,
     [QaidSheetID] bigint NULL DEFAULT 0,
     [QaidTreeCostID] bigint NULL DEFAULT 0,
-    [RawStoreID] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -3695,7 +3593,6 @@ CREATE TABLE [dbo].[TblSheet] (
     [TreeID_AlKhasmAlMoktasab] bigint NULL DEFAULT 0,
     [TreeID_AlKhasmAlMoktasab1] bigint NULL DEFAULT 0,
     [TreeID_CostSale] bigint NULL DEFAULT 0,
-    [TreeID_Customer] bigint NULL DEFAULT 0,
     [TreeID_FatoraTree] bigint NULL DEFAULT 0,
     [TreeID_FatoraTree2] bigint NULL DEFAULT 0,
     [TreeID_MandobMasrof] bigint NULL DEFAULT 0,
@@ -3712,7 +3609,6 @@ CREATE TABLE [dbo].[TblSheet] (
 GO
 
 CREATE TABLE [dbo].[TblShippingCompany] (
-    [Del] int NULL DEFAULT 0,
     [ShippingComID] bigint NULL DEFAULT 0,
     [ShippingComName] nvarchar(250) NULL
 )
@@ -3778,7 +3674,6 @@ CREATE TABLE [dbo].[TblSilaBranchLocalCopy] (
     [MachineName] nvarchar(250) NULL,
     [ProgramVersion] nvarchar(250) NULL,
     [ReconcileDiff] int NULL DEFAULT 0,
-    [ReconcileText] nvarchar(max) NULL,
     [ReconcileUtc] datetime2(0) NULL,
     [RegisteredUtc] datetime2(0) NULL,
     [ServerName] nvarchar(250) NULL
@@ -3795,7 +3690,6 @@ CREATE TABLE [dbo].[TblSilaBranchSeedLink] (
 GO
 
 CREATE TABLE [dbo].[TblSlahiaDate] (
-    [Col5] nvarchar(250) NULL,
     [ItemID] bigint NULL DEFAULT 0,
     [SlahiaDate] date NULL,
     [SlahiaMelsavel] nvarchar(250) NULL,
@@ -3807,17 +3701,7 @@ CREATE TABLE [dbo].[TblStore] (
     [StoreID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [BranchID] bigint NULL DEFAULT 0,
     [FixedAssetID] bigint NULL DEFAULT 0,
-    [IncomingBaseQuantity] decimal(18,3) NULL DEFAULT 0,
-    [ItemID] bigint NULL DEFAULT 0,
-    [MatchScore] nvarchar(250) NULL,
-    [MovementLineCount] bigint NULL DEFAULT 0,
-    [Name] nvarchar(250) NULL,
     [NetPeriodBaseQuantity] decimal(18,3) NULL DEFAULT 0,
-    [Number] bigint NULL DEFAULT 0,
-    [OutgoingBaseQuantity] decimal(18,3) NULL DEFAULT 0,
-    [ParentName] nvarchar(250) NULL,
-    [ReorderLevel] bigint NULL DEFAULT 0,
-    [StoreBalance] decimal(18,3) NULL DEFAULT 0,
     [StoreName] nvarchar(250) NULL,
     [StoreTreeID] bigint NULL DEFAULT 0
 )
@@ -3825,9 +3709,7 @@ GO
 
 CREATE TABLE [dbo].[TblStoreItem] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ItemCost] decimal(21,6) NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
-    [Qty] decimal(18,3) NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0,
     [StoreMelsavel] nvarchar(250) NULL
 )
@@ -3967,9 +3849,6 @@ CREATE TABLE [dbo].[TblTelegramBotUser] (
     [ChatId] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DisplayName] nvarchar(250) NULL,
-    [EditDate] date NULL,
-    [EditTime] time(7) NULL,
-    [EditUser] bigint NULL DEFAULT 0,
     [FirstSeenAt] datetime NULL,
     [LastLoginAt] datetime NULL,
     [SaveDate] date NULL,
@@ -4049,7 +3928,6 @@ CREATE TABLE [dbo].[TblTree] (
     [TreeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AccountClass] nvarchar(250) NULL,
     [AccountClassManual] nvarchar(250) NULL,
-    [Amount] decimal(18,3) NULL DEFAULT 0,
     [CarColor] nvarchar(250) NULL,
     [CarCountry] nvarchar(250) NULL,
     [CardParentOverrideID] bigint NULL DEFAULT 0,
@@ -4064,7 +3942,6 @@ CREATE TABLE [dbo].[TblTree] (
     [ChShowInAllTreeCost] bit NULL DEFAULT 0,
     [ContCode] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
-    [DisplayName] nvarchar(250) NULL,
     [DocumentClassification] tinyint NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time NULL,
@@ -4086,22 +3963,14 @@ CREATE TABLE [dbo].[TblTree] (
     [FatoraID] bigint NULL DEFAULT 0,
     [HajezDocumentType] bigint NULL DEFAULT 0,
     [HajezID] bigint NULL DEFAULT 0,
-    [HasChildren] bit NULL DEFAULT 0,
     [HideTree] bit NULL DEFAULT 0,
     [IsDa] bit NULL DEFAULT 0,
     [IsMa] bit NULL DEFAULT 0,
     [MarbleWasteExpenseTreeID] bigint NULL DEFAULT 0,
-    [MatchScore] nvarchar(250) NULL,
     [MelsavelFirstDa] decimal(18,3) NULL DEFAULT 0,
     [MelsavelFirstMa] decimal(18,3) NULL DEFAULT 0,
-    [MetricValue] decimal(18,3) NULL DEFAULT 0,
     [MobileNo] nvarchar(250) NULL,
-    [MovementLines] nvarchar(250) NULL,
-    [Name] nvarchar(250) NULL,
-    [Number] bigint NULL DEFAULT 0,
     [ParentID] bigint NULL DEFAULT 0,
-    [ParentName] nvarchar(250) NULL,
-    [PayrollGroup] nvarchar(100) NULL,
     [RealCheckOutDate] datetime NULL,
     [RoomStatus] nvarchar(250) NULL,
     [SaveDate] date NULL,
@@ -4125,7 +3994,6 @@ CREATE TABLE [dbo].[TblTree] (
     [TreeNum] nvarchar(250) NULL,
     [TreeNumDoted] nvarchar(250) NULL,
     [TreeParentID] bigint NULL DEFAULT 0,
-    [TreeParentName] nvarchar(250) NULL,
     [TreeType] nvarchar(250) NULL,
     [WelvezoDriverTreeID] bigint NULL DEFAULT 0
 )
@@ -4135,11 +4003,7 @@ CREATE TABLE [dbo].[TblTreeCost] (
     [TreeCostID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [HideTreeCost] bit NULL DEFAULT 0,
-    [MatchScore] nvarchar(250) NULL,
     [MobileNo] nvarchar(250) NULL,
-    [Name] nvarchar(250) NULL,
-    [Number] bigint NULL DEFAULT 0,
-    [ParentName] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -4148,7 +4012,6 @@ CREATE TABLE [dbo].[TblTreeCost] (
     [TreeGroup] nvarchar(250) NULL,
     [TreeID] bigint NULL DEFAULT 0,
     [TreeLevel] bigint NULL DEFAULT 0,
-    [TreeMelsavel] nvarchar(250) NULL,
     [TreeName] nvarchar(250) NULL,
     [TreeNote] nvarchar(max) NULL,
     [TreeNum] bigint NULL DEFAULT 0,
@@ -4218,18 +4081,9 @@ GO
 
 CREATE TABLE [dbo].[TblUnity] (
     [UnitID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Aladad] nvarchar(250) NULL,
     [DocumentDateTaslem] nvarchar(250) NULL,
-    [DocumentNo] nvarchar(200) NULL,
     [EstehqaqDate] datetime NULL,
-    [Factor] decimal(18,3) NULL DEFAULT 0,
-    [IsDefault] bit NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
-    [ItemMelsavel] nvarchar(250) NULL,
-    [Position] nvarchar(250) NULL,
-    [Price] decimal(18,3) NULL DEFAULT 0,
-    [QaidID] bigint NULL DEFAULT 0,
-    [UnitCount] bigint NULL DEFAULT 0,
     [UnitDefult] bigint NULL DEFAULT 0,
     [UnitKmia] decimal(18,3) NULL DEFAULT 0,
     [UnitName] nvarchar(max) NULL,
@@ -4241,19 +4095,15 @@ CREATE TABLE [dbo].[TblUser] (
     [UserNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AlkhasmNisba] nvarchar(250) NULL,
     [AlkhasmType] int NULL DEFAULT 0,
-    [Allowed] bit NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CardKhazenaID] bigint NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
     [EndSession] int NULL DEFAULT 0,
     [GroupNo] bigint NULL DEFAULT 0,
-    [HomeBranchID] bigint NULL DEFAULT 0,
     [IsDoctor] bit NULL DEFAULT 0,
     [IsShiftEmployee] int NULL DEFAULT 0,
     [KhazenaID] bigint NULL DEFAULT 0,
-    [MaxDiscountPercent] decimal(18,3) NULL DEFAULT 0,
     [PaletteName] nvarchar(250) NULL,
-    [PermissionInstanceID] uniqueidentifier NULL,
     [PrincipalID] bigint NULL DEFAULT 0,
     [PrincipalType] bigint NULL DEFAULT 0,
     [ResourceKey] nvarchar(250) NULL,
@@ -4262,7 +4112,6 @@ CREATE TABLE [dbo].[TblUser] (
     [TreeCostID] bigint NULL DEFAULT 0,
     [UserName] nvarchar(250) NULL,
     [UserPassword] nvarchar(250) NULL,
-    [UserSarType] bigint NULL DEFAULT 0,
     [UserSingPath] nvarchar(250) NULL
 )
 GO
@@ -4370,8 +4219,7 @@ CREATE TABLE [dbo].[TblVelratoBranchSeedTouch] (
     [Action] char(1) NULL,
     [BeforePrint] char(64) NULL,
     [Family] nvarchar(250) NULL,
-    [HeaderKey] bigint NULL DEFAULT 0,
-    [UserNo] bigint NULL DEFAULT 0
+    [HeaderKey] bigint NULL DEFAULT 0
 )
 GO
 
@@ -4511,7 +4359,6 @@ CREATE TABLE [dbo].[TblWhatsAppAutomationRule] (
     [IsEnabled] bit NULL DEFAULT 0,
     [RuleCode] nvarchar(250) NULL,
     [TemplateCode] nvarchar(250) NULL,
-    [TemplateId] bigint NULL DEFAULT 0,
     [TriggerCode] nvarchar(250) NULL,
     [UpdatedAtUtc] datetime NULL,
     [UpdatedByUser] nvarchar(250) NULL
