@@ -40,3 +40,12 @@ CREATE TABLE sila_store.WorkerLease(
     Token uniqueidentifier NULL,
     UntilUtc datetime2 NULL);
 GO
+-- The item taxonomy of a new company starts in its final form (categories, no legacy groups), so the taxonomy
+-- migration's marker is recorded as applied: the sign-in's check for it (SilaItemTaxonomyMigrationService) then finds
+-- nothing to migrate. The table is the one that migration creates.
+IF OBJECT_ID(N'dbo.TblSchemaMigration', N'U') IS NULL
+CREATE TABLE dbo.TblSchemaMigration(MigrationKey nvarchar(100) NOT NULL PRIMARY KEY,ApplicationVersion nvarchar(100) NOT NULL,AppliedAt datetime2(7) NOT NULL,AppliedUser bigint NOT NULL,BackupPath nvarchar(1000) NULL,ItemCount int NOT NULL,GroupCount int NOT NULL,ClassificationCount int NOT NULL);
+IF NOT EXISTS (SELECT 1 FROM dbo.TblSchemaMigration WHERE MigrationKey = N'InventoryItemTaxonomyV2')
+INSERT dbo.TblSchemaMigration(MigrationKey, ApplicationVersion, AppliedAt, AppliedUser, BackupPath, ItemCount, GroupCount, ClassificationCount)
+VALUES (N'InventoryItemTaxonomyV2', N'', SYSDATETIME(), 0, NULL, 0, 0, 0);
+GO
