@@ -11,7 +11,7 @@ Public Class WebScriptTests
     ' A new company as the program makes one, under the system for which Sila Web is on.
     Private Shared Function NewCompany(name As String) As String
         Dim server = "Data Source=127.0.0.1;User ID=sa;Password=Telva.Local1;Pooling=false;"
-        Using c As New SqlConnection(server & "Initial Catalog=master"), cmd As New SqlCommand("IF DB_ID(@n) IS NOT NULL EXEC(N'DROP DATABASE '+QUOTENAME(@n)); EXEC(N'CREATE DATABASE '+QUOTENAME(@n));", c)
+        Using c As New SqlConnection(server & "Initial Catalog=master"), cmd As New SqlCommand("DECLARE @q nvarchar(300)=QUOTENAME(@n),@s nvarchar(max); SET @s=CASE WHEN DB_ID(@n) IS NULL THEN N'' ELSE N'DROP DATABASE '+@q+N'; ' END+N'CREATE DATABASE '+@q; EXEC(@s);", c)
             cmd.Parameters.AddWithValue("@n", name)
             c.Open()
             cmd.ExecuteNonQuery()

@@ -15,6 +15,11 @@ IF OBJECT_ID(N'dbo.TblItemJardMemo',N'U') IS NOT NULL AND COL_LENGTH(N'dbo.TblIt
 GO
 IF OBJECT_ID(N'dbo.TblQaidNo',N'U') IS NOT NULL AND COL_LENGTH(N'dbo.TblQaidNo',N'DocumentClassification') IS NULL ALTER TABLE dbo.TblQaidNo ADD DocumentClassification tinyint NULL;
 GO
+-- A session table whose key can't hold a session id (an earlier, wrongly typed copy) has no usable row: it is made anew.
+IF OBJECT_ID(N'dbo.TblDocumentClassificationSession',N'U') IS NOT NULL AND NOT EXISTS(SELECT 1 FROM sys.columns c JOIN sys.types t ON t.user_type_id=c.user_type_id
+    WHERE c.object_id=OBJECT_ID(N'dbo.TblDocumentClassificationSession') AND c.name=N'SessionID' AND t.name=N'uniqueidentifier')
+    DROP TABLE dbo.TblDocumentClassificationSession;
+GO
 IF OBJECT_ID(N'dbo.TblDocumentClassificationSession',N'U') IS NULL
 CREATE TABLE dbo.TblDocumentClassificationSession(
     SessionID uniqueidentifier NOT NULL CONSTRAINT PK_TblDocumentClassificationSession PRIMARY KEY,

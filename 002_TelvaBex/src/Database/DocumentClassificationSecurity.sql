@@ -4,6 +4,11 @@ IF COL_LENGTH(N'dbo.TblSecurity',N'BarConfidentialDocuments') IS NULL ALTER TABL
 GO
 IF COL_LENGTH(N'dbo.TblSecurity',N'BarTopSecretDocuments') IS NULL ALTER TABLE dbo.TblSecurity ADD BarTopSecretDocuments int NULL;
 GO
+-- A generation table that can't count (an earlier, wrongly typed copy) is made anew.
+IF OBJECT_ID(N'dbo.TblDocumentClassificationSnapshotState',N'U') IS NOT NULL AND NOT EXISTS(SELECT 1 FROM sys.columns c JOIN sys.types t ON t.user_type_id=c.user_type_id
+    WHERE c.object_id=OBJECT_ID(N'dbo.TblDocumentClassificationSnapshotState') AND c.name=N'Generation' AND t.name=N'bigint')
+    DROP TABLE dbo.TblDocumentClassificationSnapshotState;
+GO
 IF OBJECT_ID(N'dbo.TblDocumentClassificationSnapshotState',N'U') IS NULL
 CREATE TABLE dbo.TblDocumentClassificationSnapshotState(
     Id int NOT NULL CONSTRAINT PK_TblDocumentClassificationSnapshotState PRIMARY KEY,
