@@ -25,13 +25,24 @@ Public Class WebScriptTests
     End Function
 
     <Fact(Skip:=NeedsServer)>
-    Public Sub WebUpgradeBuildsTheSchemaTheSyncCentreReads()
+    Public Sub WorkerUpkeepBringsAnOlderWebContractToTheOneTheSyncCentreReads()
         Dim cs = NewCompany("dbSilaWebTest")
         Dim repo As New SilaWebRepository(cs, 0)
         repo.Install()
+        ' A company left on another contract: the service's upkeep, on the main device, applies this one.
+        Using c As New SqlConnection(cs), cmd As New SqlCommand("EXEC sys.sp_updateextendedproperty @name=N'SilaWebContractSha256',@value=N'0',@level0type=N'SCHEMA',@level0name=N'sila_web'", c)
+            c.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+        Dim program = GetType(SilaWebRepository).Assembly
+        Dim mainDevice = program.GetType("TelvaBex.SilaWebMainDeviceGate").GetField("TestView", BindingFlags.Static Or BindingFlags.NonPublic)
+        mainDevice.SetValue(Nothing, Activator.CreateInstance(program.GetType("TelvaBex.SilaWebMainDeviceView"), True))
+        Try
+            Assert.Equal("applied", program.GetType("TelvaBex.SilaWebContractUpkeep").GetMethod("RunHeadlessContractUpdate", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, {cs, False}))
+        Finally
+            mainDevice.SetValue(Nothing, Nothing)
+        End Try
         Assert.Equal(SilaWebRepository.ScriptHash(SilaWebRepository.SchemaScript()), repo.InstalledContractHash())
-        ' The worker's and the sync centre's upkeep: an installed schema is brought to the contract again.
-        Assert.True(repo.ApplyContractUpdate())
         Dim snapshot = New SilaWebSyncCenterService(cs, 0).LoadSnapshot(New SilaWebSyncFilter(), 7)
         Assert.Equal("", snapshot.SchemaMessage)
         Assert.Equal(1, snapshot.Worker.Rows.Count)
