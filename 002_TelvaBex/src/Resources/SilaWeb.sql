@@ -102,7 +102,7 @@ CREATE TABLE sila_web.Request(
     ResultJson nvarchar(max) NULL,
     LastActor bigint NULL,
     Origin varchar(10) NOT NULL CONSTRAINT DF_SilaWebRequest_Origin DEFAULT 'web',
-    App varchar(20) NULL,
+    App varchar(32) NULL,
     OfflineDevice varchar(3) NULL,
     OfflineRef nvarchar(40) NULL,
     Seq bigint NULL,
@@ -576,30 +576,38 @@ BEGIN
 END
 GO
 -- A desktop device's registration: its code, its next sequence number and the company key.
+-- Refusals carry the numbers the caller maps: 51700 web off, 51701 device released, 51702 the
+-- user is no administrator (as the web's own administration demands).
 CREATE OR ALTER PROCEDURE sila_web.v1_desktop_device_register
     @DeviceKey uniqueidentifier,@UserNo bigint,@Machine varchar(128),@SignKey nvarchar(max),
     @CompanyPublicKey nvarchar(max)=NULL,@CompanyPrivateKey nvarchar(max)=NULL
 AS
 BEGIN
     SET NOCOUNT ON;
+    IF NOT EXISTS(SELECT 1 FROM sila_web.Settings WHERE Id=1 AND Enabled=1) THROW 51700,'WEB_DESKTOP_DISABLED',1;
+    IF @UserNo<>0 AND NOT EXISTS(SELECT 1 FROM dbo.TblUser u JOIN dbo.TblSecurity g ON g.GroupNo=u.GroupNo WHERE u.UserNo=@UserNo AND ISNULL(g.BarSecurity,0)<>0)
+        THROW 51702,'WEB_DESKTOP_NOT_ADMIN',1;
+    IF EXISTS(SELECT 1 FROM sila_web.PosDevice WHERE DeviceKey=@DeviceKey AND Kind='desktop' AND Released=1) THROW 51701,'WEB_DESKTOP_DEVICE_INVALID',1;
     IF NOT EXISTS(SELECT 1 FROM sila_web.DesktopOfflineKey WHERE Id=1)
     BEGIN
-        IF @CompanyPublicKey IS NULL OR @CompanyPrivateKey IS NULL THROW 51440,'WEB_DESKTOP_KEY_MISSING',1;
+        IF @CompanyPublicKey IS NULL OR @CompanyPrivateKey IS NULL THROW 51701,'WEB_DESKTOP_KEY_MISSING',1;
         INSERT sila_web.DesktopOfflineKey(Id,PublicKey,PrivateKey) VALUES(1,@CompanyPublicKey,@CompanyPrivateKey);
     END
     IF EXISTS(SELECT 1 FROM sila_web.PosDevice WHERE DeviceKey=@DeviceKey AND Kind='desktop')
-        UPDATE sila_web.PosDevice SET UserNo=@UserNo,Machine=@Machine,SignKey=@SignKey,Released=0,LastSeenUtc=SYSUTCDATETIME()
+        UPDATE sila_web.PosDevice SET UserNo=@UserNo,Machine=@Machine,SignKey=@SignKey,LastSeenUtc=SYSUTCDATETIME()
         WHERE DeviceKey=@DeviceKey AND Kind='desktop';
     ELSE
         INSERT sila_web.PosDevice(DeviceCode,DeviceKey,UserNo,Kind,Machine,SignKey,LastSeenUtc)
-        SELECT ISNULL(MAX(DeviceCode),0)+1,@DeviceKey,@UserNo,'desktop',@Machine,@SignKey,SYSUTCDATETIME() FROM sila_web.PosDevice;
+        SELECT ISNULL(MAX(DeviceCode),0)+1,@DeviceKey,@UserNo,'desktop',@Machine,@SignKey,SYSUTCDATETIME() FROM sila_web.PosDevice WITH(UPDLOCK,HOLDLOCK);
     INSERT sila_web.Audit(Actor,Action,EntityID) VALUES(@UserNo,N'desktop_register',CONVERT(nvarchar(100),@DeviceKey));
     SELECT d.DeviceCode,d.LastSeq+1 NextSeq,k.PublicKey CompanyPublicKey
     FROM sila_web.PosDevice d CROSS JOIN sila_web.DesktopOfflineKey k
     WHERE d.DeviceKey=@DeviceKey AND d.Kind='desktop' AND k.Id=1;
 END
 GO
--- One offline entry of a desktop device into the request queue; answers its Status.
+-- One offline entry of a desktop device into the request queue; answers its Status
+-- ('received' or 'already_received'). 51700 web off and 51701 device unknown stop the run;
+-- 51705 stopped device and 51411 a different entry under the same id refuse the entry.
 CREATE OR ALTER PROCEDURE sila_web.v1_desktop_submit
     @DeviceKey uniqueidentifier,@UserNo bigint,@BranchID bigint,@RequestID uniqueidentifier,@Kind varchar(40),
     @Payload nvarchar(max),@Seq bigint,@PrevSeal varchar(64),@Seal varchar(64),@Signature varchar(1024),@App varchar(32),
@@ -607,17 +615,22 @@ CREATE OR ALTER PROCEDURE sila_web.v1_desktop_submit
 AS
 BEGIN
     SET NOCOUNT ON;
-    DECLARE @code int,@stopped bit,@last bigint;
+    DECLARE @code int,@stopped bit,@last bigint,@device varchar(3),@hash varbinary(32);
+    IF NOT EXISTS(SELECT 1 FROM sila_web.Settings WHERE Id=1 AND Enabled=1) THROW 51700,'WEB_DESKTOP_DISABLED',1;
     SELECT @code=DeviceCode,@stopped=Stopped,@last=LastSeq FROM sila_web.PosDevice WITH(UPDLOCK,HOLDLOCK)
     WHERE DeviceKey=@DeviceKey AND Kind='desktop' AND Released=0;
-    IF @code IS NULL BEGIN SELECT 'device_invalid' Status; RETURN; END
-    IF EXISTS(SELECT 1 FROM sila_web.Request WHERE RequestID=@RequestID) BEGIN SELECT 'already_received' Status; RETURN; END
-    IF @stopped=1 BEGIN SELECT 'device_stopped' Status; RETURN; END
+    IF @code IS NULL THROW 51701,'WEB_DESKTOP_DEVICE_INVALID',1;
+    SET @hash=HASHBYTES('SHA2_256',CONVERT(varbinary(max),@Payload));
+    IF EXISTS(SELECT 1 FROM sila_web.Request WHERE RequestID=@RequestID)
+    BEGIN
+        IF EXISTS(SELECT 1 FROM sila_web.Request WHERE RequestID=@RequestID AND PayloadHash=@hash) BEGIN SELECT 'already_received' Status; RETURN; END;
+        THROW 51411,'WEB_REQUEST_CONFLICT',1;
+    END
+    IF @stopped=1 THROW 51705,'WEB_DESKTOP_DEVICE_STOPPED',1;
+    SET @device=CASE WHEN @code>=100 THEN CONVERT(varchar(3),@code) ELSE RIGHT('0'+CONVERT(varchar(3),@code),2) END;
     INSERT sila_web.Request(RequestID,UserNo,Kind,Payload,PayloadHash,State,Origin,App,OfflineDevice,OfflineRef,Seq,CapturedUtc,LocalDate,BranchID)
-    VALUES(@RequestID,@UserNo,@Kind,@Payload,HASHBYTES('SHA2_256',CONVERT(varbinary(max),@Payload)),
-           CASE WHEN @Voided=1 THEN 'cancelled' ELSE 'pending' END,'desktop',@App,
-           RIGHT('00'+CONVERT(varchar(3),@code),CASE WHEN @code>=100 THEN 3 ELSE 2 END),
-           CONVERT(nvarchar(40),@Seq),@Seq,@CapturedUtc,@LocalDate,NULLIF(@BranchID,0));
+    VALUES(@RequestID,@UserNo,@Kind,@Payload,@hash,CASE WHEN @Voided=1 THEN 'cancelled' ELSE 'pending' END,'desktop',@App,
+           @device,CONVERT(nvarchar(40),@Seq),@Seq,@CapturedUtc,@LocalDate,NULLIF(@BranchID,0));
     UPDATE sila_web.PosDevice SET LastSeq=CASE WHEN @Seq>LastSeq THEN @Seq ELSE LastSeq END,
         GapCount=GapCount+CASE WHEN @Seq>@last+1 THEN 1 ELSE 0 END,LastSeenUtc=SYSUTCDATETIME()
     WHERE DeviceCode=@code;
@@ -633,7 +646,7 @@ BEGIN
     SELECT r.RequestID,r.State,r.ErrorCode,r.ResultCode,r.DocumentNo
     FROM sila_web.Request r
     JOIN sila_web.PosDevice d ON d.DeviceKey=@DeviceKey AND d.Kind='desktop'
-    WHERE r.Origin='desktop' AND r.OfflineDevice=RIGHT('00'+CONVERT(varchar(3),d.DeviceCode),CASE WHEN d.DeviceCode>=100 THEN 3 ELSE 2 END)
+    WHERE r.Origin='desktop' AND r.OfflineDevice=CASE WHEN d.DeviceCode>=100 THEN CONVERT(varchar(3),d.DeviceCode) ELSE RIGHT('0'+CONVERT(varchar(3),d.DeviceCode),2) END
       AND CHARINDEX(LOWER(CONVERT(varchar(36),r.RequestID)),LOWER(@RequestIDs))>0;
 END
 GO
