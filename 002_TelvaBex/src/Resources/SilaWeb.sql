@@ -536,25 +536,36 @@ OUTER APPLY(SELECT TOP(1) x.Waiting,x.Del FROM(
     UNION ALL SELECT 4,CONVERT(int,ISNULL(q.DocumentWait,0)),CONVERT(int,ISNULL(q.Del,0)) FROM dbo.TblQaidNo q WHERE q.DocumentID=r.DocumentID AND q.DocumentType=r.SheetID) x
     ORDER BY x.Rank) d;
 GO
+-- Stopping, resuming and naming a desktop device, and choosing who may work offline, are the
+-- administrator's (51702 otherwise); 51701 is a device that isn't prepared here.
 CREATE OR ALTER PROCEDURE sila_web.v1_desktop_device_stop
     @DeviceKey uniqueidentifier,@Stop bit,@Actor bigint
 AS
 BEGIN
     SET NOCOUNT ON;
+    IF @Actor<>0 AND NOT EXISTS(SELECT 1 FROM dbo.TblUser u JOIN dbo.TblSecurity g ON g.GroupNo=u.GroupNo WHERE u.UserNo=@Actor AND ISNULL(g.BarSecurity,0)<>0)
+        THROW 51702,'WEB_DESKTOP_NOT_ADMIN',1;
     UPDATE sila_web.PosDevice SET Stopped=@Stop,StoppedUtc=CASE WHEN @Stop=1 THEN SYSUTCDATETIME() END
-    WHERE DeviceKey=@DeviceKey AND Kind='desktop';
+    WHERE DeviceKey=@DeviceKey AND Kind='desktop' AND Released=0;
+    IF @@ROWCOUNT=0 THROW 51701,'WEB_DESKTOP_DEVICE_INVALID',1;
     INSERT sila_web.Audit(Actor,Action,EntityID) VALUES(@Actor,CASE WHEN @Stop=1 THEN N'desktop_stop' ELSE N'desktop_resume' END,CONVERT(nvarchar(100),@DeviceKey));
 END
 GO
+-- Answers the device's code and the name saved (NULL when cleared).
 CREATE OR ALTER PROCEDURE sila_web.v1_desktop_device_name
     @DeviceKey uniqueidentifier,@Name nvarchar(60),@Actor bigint
 AS
 BEGIN
     SET NOCOUNT ON;
-    UPDATE sila_web.PosDevice SET DeviceName=NULLIF(LTRIM(RTRIM(@Name)),N'') WHERE DeviceKey=@DeviceKey AND Kind='desktop';
+    IF @Actor<>0 AND NOT EXISTS(SELECT 1 FROM dbo.TblUser u JOIN dbo.TblSecurity g ON g.GroupNo=u.GroupNo WHERE u.UserNo=@Actor AND ISNULL(g.BarSecurity,0)<>0)
+        THROW 51702,'WEB_DESKTOP_NOT_ADMIN',1;
+    UPDATE sila_web.PosDevice SET DeviceName=NULLIF(LTRIM(RTRIM(@Name)),N'') WHERE DeviceKey=@DeviceKey AND Kind='desktop' AND Released=0;
+    IF @@ROWCOUNT=0 THROW 51701,'WEB_DESKTOP_DEVICE_INVALID',1;
     INSERT sila_web.Audit(Actor,Action,EntityID,Detail) VALUES(@Actor,N'desktop_name',CONVERT(nvarchar(100),@DeviceKey),@Name);
+    SELECT CONVERT(int,DeviceCode) DeviceCode,CONVERT(nvarchar(60),DeviceName) DeviceName FROM sila_web.PosDevice WHERE DeviceKey=@DeviceKey AND Kind='desktop';
 END
 GO
+-- A desktop device reports the span of reference data it holds; answers how many devices took it.
 CREATE OR ALTER PROCEDURE sila_web.v1_desktop_device_reference
     @DeviceKey uniqueidentifier,@Action varchar(10),@SinceUtc datetime2(0),@AsOfUtc datetime2(0)
 AS
@@ -565,14 +576,18 @@ BEGIN
     SELECT CONVERT(int,@@ROWCOUNT);
 END
 GO
+-- Whether a user may work offline on the company's desktops (51705: no such user).
 CREATE OR ALTER PROCEDURE sila_web.v1_desktop_user_offline
-    @UserNo bigint,@Actor bigint,@Excluded bit
+    @UserNo bigint,@Allowed bit,@Actor bigint
 AS
 BEGIN
     SET NOCOUNT ON;
-    UPDATE sila_web.DesktopOfflineUser SET Excluded=@Excluded,UpdatedBy=@Actor,UpdatedUtc=SYSUTCDATETIME() WHERE UserNo=@UserNo;
-    IF @@ROWCOUNT=0 INSERT sila_web.DesktopOfflineUser(UserNo,Excluded,UpdatedBy) VALUES(@UserNo,@Excluded,@Actor);
-    INSERT sila_web.Audit(Actor,Action,EntityID) VALUES(@Actor,CASE WHEN @Excluded=1 THEN N'desktop_user_off' ELSE N'desktop_user_on' END,CONVERT(nvarchar(100),@UserNo));
+    IF @Actor<>0 AND NOT EXISTS(SELECT 1 FROM dbo.TblUser u JOIN dbo.TblSecurity g ON g.GroupNo=u.GroupNo WHERE u.UserNo=@Actor AND ISNULL(g.BarSecurity,0)<>0)
+        THROW 51702,'WEB_DESKTOP_NOT_ADMIN',1;
+    IF @UserNo<=0 OR NOT EXISTS(SELECT 1 FROM dbo.TblUser WHERE UserNo=@UserNo) THROW 51705,'WEB_DESKTOP_USER_INVALID',1;
+    UPDATE sila_web.DesktopOfflineUser SET Excluded=CASE WHEN @Allowed=1 THEN 0 ELSE 1 END,UpdatedBy=@Actor,UpdatedUtc=SYSUTCDATETIME() WHERE UserNo=@UserNo;
+    IF @@ROWCOUNT=0 INSERT sila_web.DesktopOfflineUser(UserNo,Excluded,UpdatedBy) VALUES(@UserNo,CASE WHEN @Allowed=1 THEN 0 ELSE 1 END,@Actor);
+    INSERT sila_web.Audit(Actor,Action,EntityID) VALUES(@Actor,CASE WHEN @Allowed=1 THEN N'desktop_user_on' ELSE N'desktop_user_off' END,CONVERT(nvarchar(100),@UserNo));
 END
 GO
 -- A desktop device's registration: its code, its next sequence number and the company key.
