@@ -7,6 +7,10 @@ CREATE TABLE sila_web.StudioReport(
 GO
 IF COL_LENGTH(N'sila_web.StudioReport',N'OwnerUserNo') IS NULL ALTER TABLE sila_web.StudioReport ADD OwnerUserNo bigint NULL;
 GO
+IF COL_LENGTH(N'sila_web.StudioReport',N'Title') IS NULL ALTER TABLE sila_web.StudioReport ADD Title nvarchar(200) NULL;
+GO
+IF COL_LENGTH(N'sila_web.StudioReport',N'IsFavourite') IS NULL ALTER TABLE sila_web.StudioReport ADD IsFavourite bit NOT NULL CONSTRAINT DF_StudioReport_IsFavourite DEFAULT 0;
+GO
 IF OBJECT_ID(N'sila_web.StudioRevision',N'U') IS NULL
 CREATE TABLE sila_web.StudioRevision(
     ReportID bigint NOT NULL CONSTRAINT FK_StudioRevision_Report REFERENCES sila_web.StudioReport(ReportID),
@@ -69,38 +73,59 @@ BEGIN
     WHERE RequestID=@RequestID AND LeaseToken=@LeaseToken AND State='processing';
 END
 GO
--- The saved-report library. Answers one JSON object: a report's current definition for
--- get/read, the new revision for save.
+-- The saved-report library. Answers one JSON object: the user's reports for list, a report's
+-- current definition for get/read, the new revision for save, the mark for favourite.
 CREATE OR ALTER PROCEDURE sila_web.report_studio_library
     @UserNo bigint,@CanAdmin bit,@Action varchar(32),@Payload nvarchar(max),@RequestID uniqueidentifier
 AS
 BEGIN
     SET NOCOUNT ON;
-    DECLARE @report bigint=TRY_CONVERT(bigint,JSON_VALUE(@Payload,'$.report_id')),@revision int,@definition nvarchar(max);
+    DECLARE @report bigint=TRY_CONVERT(bigint,JSON_VALUE(@Payload,'$.report_id')),@revision int,@definition nvarchar(max),@title nvarchar(200);
+    IF @Action='list'
+    BEGIN
+        SELECT N'{"reports":['+ISNULL(STRING_AGG(CONVERT(nvarchar(max),N'{"report_id":'+CONVERT(nvarchar(20),ReportID)+N',"revision":'+CONVERT(nvarchar(20),CurrentRevision)
+                 +N',"title":"'+STRING_ESCAPE(ISNULL(Title,N''),'json')+N'","scope":"'+CASE WHEN OwnerUserNo=@UserNo THEN N'mine' ELSE N'company' END
+                 +N'","library":"saved","is_favourite":'+CASE WHEN IsFavourite=1 THEN N'true' ELSE N'false' END+N'}'),N','),N'')+N']}'
+        FROM sila_web.StudioReport
+        WHERE CurrentRevision>0 AND (@CanAdmin=1 OR ISNULL(OwnerUserNo,@UserNo)=@UserNo);
+        RETURN;
+    END
     IF @Action IN('get','read')
     BEGIN
-        SELECT @revision=s.CurrentRevision,@definition=r.DefinitionJson
+        SELECT @revision=s.CurrentRevision,@definition=r.DefinitionJson,@title=s.Title
         FROM sila_web.StudioReport s JOIN sila_web.StudioRevision r ON r.ReportID=s.ReportID AND r.Revision=s.CurrentRevision
         WHERE s.ReportID=@report AND (@CanAdmin=1 OR ISNULL(s.OwnerUserNo,@UserNo)=@UserNo);
         IF @definition IS NULL THROW 51452,'REPORT_STUDIO_NOT_FOUND',1;
-        SELECT N'{"report_id":'+CONVERT(nvarchar(20),@report)+N',"revision":'+CONVERT(nvarchar(20),@revision)+N',"definition":'+@definition+N'}';
+        SELECT N'{"report_id":'+CONVERT(nvarchar(20),@report)+N',"revision":'+CONVERT(nvarchar(20),@revision)
+              +N',"title":"'+STRING_ESCAPE(ISNULL(@title,N''),'json')+N'","definition":'+@definition+N'}';
         RETURN;
     END
     IF @Action='save'
     BEGIN
         SET @definition=JSON_QUERY(@Payload,'$.definition');
+        SET @title=LEFT(JSON_VALUE(@Payload,'$.title'),200);
         IF @definition IS NULL THROW 51453,'REPORT_STUDIO_DEFINITION_MISSING',1;
         IF @report IS NULL
         BEGIN
-            INSERT sila_web.StudioReport(CurrentRevision,OwnerUserNo) VALUES(0,@UserNo);
+            INSERT sila_web.StudioReport(CurrentRevision,OwnerUserNo,Title) VALUES(0,@UserNo,@title);
             SET @report=SCOPE_IDENTITY();
         END
         ELSE IF NOT EXISTS(SELECT 1 FROM sila_web.StudioReport WHERE ReportID=@report AND (@CanAdmin=1 OR ISNULL(OwnerUserNo,@UserNo)=@UserNo))
             THROW 51433,'WEB_PERMISSION_DENIED',1;
         SELECT @revision=CurrentRevision+1 FROM sila_web.StudioReport WITH(UPDLOCK) WHERE ReportID=@report;
+        IF JSON_VALUE(@Payload,'$.expected_revision') IS NOT NULL AND TRY_CONVERT(int,JSON_VALUE(@Payload,'$.expected_revision'))<>@revision-1
+            THROW 51454,'REPORT_STUDIO_REVISION_CHANGED',1;
         INSERT sila_web.StudioRevision(ReportID,Revision,DefinitionJson) VALUES(@report,@revision,@definition);
-        UPDATE sila_web.StudioReport SET CurrentRevision=@revision WHERE ReportID=@report;
+        UPDATE sila_web.StudioReport SET CurrentRevision=@revision,Title=ISNULL(@title,Title) WHERE ReportID=@report;
         SELECT N'{"report_id":'+CONVERT(nvarchar(20),@report)+N',"revision":'+CONVERT(nvarchar(20),@revision)+N'}';
+        RETURN;
+    END
+    IF @Action='favourite'
+    BEGIN
+        UPDATE sila_web.StudioReport SET IsFavourite=CASE WHEN JSON_VALUE(@Payload,'$.is_favourite')='true' THEN 1 ELSE 0 END
+        WHERE ReportID=@report AND (@CanAdmin=1 OR ISNULL(OwnerUserNo,@UserNo)=@UserNo);
+        IF @@ROWCOUNT<>1 THROW 51452,'REPORT_STUDIO_NOT_FOUND',1;
+        SELECT N'{"report_id":'+CONVERT(nvarchar(20),@report)+N'}';
         RETURN;
     END;
     THROW 51450,'REPORT_STUDIO_ACTION_UNAVAILABLE',1;
