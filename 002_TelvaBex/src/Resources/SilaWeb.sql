@@ -447,7 +447,8 @@ CREATE TABLE sila_web.ReportCatalog(
     GroupKey varchar(40) NOT NULL,
     Title nvarchar(200) NOT NULL,
     Params nvarchar(max) NULL,
-    Source nvarchar(max) NULL,
+    Source varchar(10) NULL,
+    FunctionName nvarchar(128) NULL,
     Columns nvarchar(max) NULL,
     DesktopForm nvarchar(100) NULL,
     Orientation varchar(10) NULL,
@@ -468,10 +469,11 @@ AS
 SELECT c.PermissionKey CapabilityKey,c.Allowed
 FROM sila_web.UserCapability c JOIN sila_web.v1_ctx() x ON x.UserNo=c.UserNo;
 GO
--- The reports the web offers; cost-only columns stay hidden (no capability grants cost here).
+-- The reports the web offers (the catalog ships empty: a report is added with its row); cost-only
+-- columns stay hidden (no capability grants cost here).
 CREATE OR ALTER VIEW sila_web.v1_report_catalog
 AS
-SELECT ReportKey,GroupKey,Title,Params,Source,Columns,DesktopForm,Orientation,SortOrder,
+SELECT ReportKey,GroupKey,Title,Params,Source,FunctionName,Columns,DesktopForm,Orientation,SortOrder,
        CONVERT(bit,0) CanSeeCost
 FROM sila_web.ReportCatalog WHERE Enabled=1;
 GO
