@@ -1,6 +1,7 @@
--- A journal entry is as secret as the most secret document that posted it (stock counts count
--- where the desktop has set them up).
-IF OBJECT_ID(N'dbo.TblItemJardMemo',N'U') IS NOT NULL
+-- A journal entry is as secret as the most secret document that posted it. The function reads
+-- every source book, the stock counts and work orders too, so it is made once the desktop has set stock counts
+-- up; until then the engine's backfill, which asks for it, leaves journals as they are.
+IF OBJECT_ID(N'dbo.TblItemJardMemo',N'U') IS NOT NULL AND OBJECT_ID(N'dbo.TblGarmetraAmal',N'U') IS NOT NULL
 EXEC(N'CREATE OR ALTER FUNCTION dbo.fnSilaSourceJournalClassification(@QaidID bigint)
 RETURNS TABLE
 AS RETURN
@@ -8,13 +9,6 @@ SELECT MAX(x.Level) Level FROM (
     SELECT CONVERT(tinyint,DocumentClassification) Level FROM dbo.TblFatora WHERE QaidID=@QaidID AND DocumentClassification>0
     UNION ALL SELECT CONVERT(tinyint,DocumentClassification) FROM dbo.TblEsal WHERE QaidID=@QaidID AND DocumentClassification>0
     UNION ALL SELECT CONVERT(tinyint,DocumentClassification) FROM dbo.TblFinancialTxn WHERE QaidID=@QaidID AND DocumentClassification>0
-    UNION ALL SELECT CONVERT(tinyint,DocumentClassification) FROM dbo.TblItemJardMemo WHERE QaidID=@QaidID AND DocumentClassification>0) x;');
-ELSE
-EXEC(N'CREATE OR ALTER FUNCTION dbo.fnSilaSourceJournalClassification(@QaidID bigint)
-RETURNS TABLE
-AS RETURN
-SELECT MAX(x.Level) Level FROM (
-    SELECT CONVERT(tinyint,DocumentClassification) Level FROM dbo.TblFatora WHERE QaidID=@QaidID AND DocumentClassification>0
-    UNION ALL SELECT CONVERT(tinyint,DocumentClassification) FROM dbo.TblEsal WHERE QaidID=@QaidID AND DocumentClassification>0
-    UNION ALL SELECT CONVERT(tinyint,DocumentClassification) FROM dbo.TblFinancialTxn WHERE QaidID=@QaidID AND DocumentClassification>0) x;');
+    UNION ALL SELECT CONVERT(tinyint,DocumentClassification) FROM dbo.TblItemJardMemo WHERE QaidID=@QaidID AND DocumentClassification>0
+    UNION ALL SELECT CONVERT(tinyint,DocumentClassification) FROM dbo.TblGarmetraAmal WHERE (QaidID_GarmetraAmalCost=@QaidID OR QaidID_GarmetraAmalClose=@QaidID) AND DocumentClassification>0) x;');
 GO

@@ -19,6 +19,6 @@ GO
 CREATE OR ALTER VIEW sila_web.v1_financial_report_scope
 AS
 SELECT r.ReportKey,CONVERT(bit,1) Ready
-FROM sila_web.v1_report_catalog r
-WHERE EXISTS(SELECT 1 FROM sila_web.v1_financial_scope);
+FROM sila_web.ReportCatalog r
+WHERE r.Enabled=1 AND EXISTS(SELECT 1 FROM sila_web.v1_ctx());
 GO
