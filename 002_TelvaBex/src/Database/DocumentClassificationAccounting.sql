@@ -1,6 +1,7 @@
 -- A journal entry is as secret as the most secret document that posted it. The function reads
--- every source book, the stock counts and work orders too, so it is made once the desktop has set stock counts
--- up; until then the engine's backfill, which asks for it, leaves journals as they are.
+-- every source book, the stock counts and work orders too, so it is made once the desktop has
+-- set stock counts up; until then the engine's backfill, which asks for it, leaves journals as
+-- they are.
 IF OBJECT_ID(N'dbo.TblItemJardMemo',N'U') IS NOT NULL AND OBJECT_ID(N'dbo.TblGarmetraAmal',N'U') IS NOT NULL
 EXEC(N'CREATE OR ALTER FUNCTION dbo.fnSilaSourceJournalClassification(@QaidID bigint)
 RETURNS TABLE
