@@ -43,6 +43,8 @@ Public Class WebScriptTests
             mainDevice.SetValue(Nothing, Nothing)
         End Try
         Assert.Equal(SilaWebRepository.ScriptHash(SilaWebRepository.SchemaScript()), repo.InstalledContractHash())
+        ' The branch-scope add-ons ran with it.
+        Assert.Equal(1, Convert.ToInt32(repo.Read("SELECT CASE WHEN OBJECT_ID(N'sila_web.v1_financial_scope') IS NOT NULL AND OBJECT_ID(N'sila_web.report_studio_library',N'P') IS NOT NULL THEN 1 ELSE 0 END").Rows(0)(0)))
         Dim snapshot = New SilaWebSyncCenterService(cs, 0).LoadSnapshot(New SilaWebSyncFilter(), 7)
         Assert.Equal("", snapshot.SchemaMessage)
         Assert.Equal(1, snapshot.Worker.Rows.Count)
