@@ -3,10 +3,12 @@ Imports System.Reflection
 Imports TelvaBex
 
 ' The Sila Web schema (with its add-ons) and the document-classification scripts, run where the
-' program runs them, on a new company. They need the SQL Server replacement (stubs/SqlServer) and the
-' company template; until both are in the build they are skipped with that reason.
+' program runs them, on a new company made from the company template on the SQL Server replacement
+' (stubs/SqlServer). Skipped until the template loads there and the replacement takes what the
+' classification's row filter needs.
 Public Class WebScriptTests
-    Private Const NeedsServer As String = "needs the SQL Server replacement and the company template"
+    Private Const NeedsServer As String = "needs a company template that loads on the SQL Server replacement (ViewFatora, vw_AdmissionNo, numeric invoice and receipt amounts)"
+    Private Const NeedsPolicy As String = NeedsServer & " and CREATE SECURITY POLICY there"
 
     ' A new company as the program makes one, under the system for which Sila Web is on.
     Private Shared Function NewCompany(name As String) As String
@@ -51,7 +53,7 @@ Public Class WebScriptTests
         Assert.Equal(0, snapshot.Requests.Rows.Count)
     End Sub
 
-    <Fact(Skip:=NeedsServer)>
+    <Fact(Skip:=NeedsPolicy)>
     Public Sub SignInWithLabelsInstallsTheClassificationScripts()
         Dim cs = NewCompany("dbClassificationTest")
         Call New SilaWebRepository(cs, 0).Install()
