@@ -643,7 +643,7 @@ Partial Public Class VelratoArchiveCenterStore
         End Using
         ' The levels are 0 for normal, 1 for confidential and 2 for top secret.
         Dim userLevel = If(user.Flag("BarTopSecretDocuments"), 2, If(user.Flag("BarConfidentialDocuments"), 1, 0))
-        Using command = VelratoArchiveSql.ArchiveCommand(c, tx, "SELECT dbo.fnVelratoDocumentReferenceLevel(@document,@sheet)", "@document", reference.DocumentID, "@sheet", reference.DocumentType)
+        Using command = VelratoArchiveSql.ArchiveCommand(c, tx, "SELECT dbo.fnSilaDocumentReferenceLevel(@document,@sheet)", "@document", reference.DocumentID, "@sheet", reference.DocumentType)
             Dim value = command.ExecuteScalar()
             ' A NULL document level is treated as a denial.
             If value Is Nothing OrElse value Is DBNull.Value OrElse Convert.ToInt32(value) > userLevel Then Throw New UnauthorizedAccessException("لم تعد مشاركة الملف مسموحة.")

@@ -1,4 +1,4 @@
--- Document secrecy levels (0 ordinary, 1 restricted, 2 confidential, 3 top secret): the switch,
+-- Document secrecy levels (0 ordinary, 1 confidential, 2 top secret): the switch,
 -- the level column of each document family, and the signed-in sessions with their clearance.
 -- The row filter (DocumentClassificationSecurity.sql) is made again after the functions it calls.
 IF OBJECT_ID(N'dbo.SilaDocumentClassificationPolicy',N'SP') IS NOT NULL DROP SECURITY POLICY dbo.SilaDocumentClassificationPolicy;
@@ -42,7 +42,7 @@ BEGIN
     DECLARE @session uniqueidentifier=COALESCE(TRY_CONVERT(uniqueidentifier,SESSION_CONTEXT(N'sila_privacy_session')),
                                                TRY_CONVERT(uniqueidentifier,SESSION_CONTEXT(N'sila_web_session')),
                                                TRY_CONVERT(uniqueidentifier,RIGHT(APP_NAME(),36)));
-    IF @session IS NULL RETURN 3;
+    IF @session IS NULL RETURN 2;
     DECLARE @level tinyint;
     SELECT @level=s.MaxLevel FROM dbo.TblDocumentClassificationSession s
     WHERE s.SessionID=@session AND s.Del=0 AND s.PermissionGeneration<>N'INVALID' AND s.ExpiresUtc>SYSUTCDATETIME();

@@ -13,3 +13,12 @@ SELECT MAX(x.Level) Level FROM (
     UNION ALL SELECT CONVERT(tinyint,DocumentClassification) FROM dbo.TblItemJardMemo WHERE QaidID=@QaidID AND DocumentClassification>0
     UNION ALL SELECT CONVERT(tinyint,DocumentClassification) FROM dbo.TblGarmetraAmal WHERE (QaidID_GarmetraAmalCost=@QaidID OR QaidID_GarmetraAmalClose=@QaidID) AND DocumentClassification>0) x;');
 GO
+-- An account's journal lines that a restricted session may count in its currency balances: those
+-- of journal entries within the session's clearance.
+CREATE OR ALTER FUNCTION dbo.fnVelratoClassifiedCurrencyAmounts(@TreeID bigint)
+RETURNS TABLE
+AS RETURN
+SELECT q.TreeID,q.CurrID,q.Currma,q.Currda,q.ma,q.da,q.DocumentWait,q.Del,q.QaidID
+FROM dbo.TblQaid q JOIN dbo.TblQaidNo n ON n.QaidID=q.QaidID
+WHERE q.TreeID=@TreeID AND ISNULL(n.DocumentClassification,0)<=dbo.fnSilaClassifiedMaxLevel();
+GO
