@@ -808,3 +808,43 @@ AS RETURN
 SELECT CONVERT(nvarchar(20),NULL) AccountType,CONVERT(bigint,0) TreeID,CONVERT(decimal(18,3),0) Delivered,CONVERT(int,0) PendingSettlements
 WHERE 1=0;');
 GO
+-- A visit to a CRM customer from the web: arrival (checkin) on an open activity of the user's,
+-- once per activity, and leaving (checkout) the activity's latest open visit. The arrival time is
+-- the server's; a device clock more than ten minutes off is kept as a note. A refused location is
+-- stored without coordinates.
+CREATE OR ALTER PROCEDURE sila_web.proc_set_crm_visit
+    @UserNo bigint,@SessionID uniqueidentifier,@RequestID uniqueidentifier,@Version smallint,@Action nvarchar(16),
+    @ActivityID nvarchar(64),@Latitude decimal(9,6)=NULL,@Longitude decimal(9,6)=NULL,@AccuracyMeters int=NULL,
+    @CapturedUtc datetime2(3),@Denied bit,@ConnectionString nvarchar(4000)=NULL,@IsConfirmed bit OUTPUT
+AS
+BEGIN
+    SET NOCOUNT ON;
+    SET @IsConfirmed=0;
+    IF OBJECT_ID(N'dbo.TblCrmVisit',N'U') IS NULL OR OBJECT_ID(N'dbo.TblCrmActivity',N'U') IS NULL THROW 51460,'WEB_CRM_UNAVAILABLE',1;
+    DECLARE @activity bigint=TRY_CONVERT(bigint,@ActivityID),@party bigint,@status nvarchar(20),@visit bigint,
+            @note nvarchar(200)=CASE WHEN ABS(DATEDIFF(minute,@CapturedUtc,SYSUTCDATETIME()))>10
+                THEN N'وقت جهاز المندوب: '+CONVERT(nvarchar(16),@CapturedUtc,120) END;
+    SELECT @party=PartyId,@status=Status FROM dbo.TblCrmActivity WITH(UPDLOCK,HOLDLOCK)
+    WHERE ID=@activity AND OwnerUser=@UserNo AND Archived=0;
+    IF @party IS NULL THROW 51433,'WEB_PERMISSION_DENIED',1;
+    IF @Action=N'checkin'
+    BEGIN
+        IF @status<>N'Open' THROW 51411,'WEB_REQUEST_CONFLICT',1;
+        IF EXISTS(SELECT 1 FROM dbo.TblCrmVisit WHERE ActivityId=@activity) THROW 51411,'WEB_REQUEST_CONFLICT',1;
+        INSERT dbo.TblCrmVisit(ActivityId,PartyId,UserNo,CheckInUtc,CheckInLat,CheckInLng,CheckInAccuracy,CheckInDenied,Source,Notes)
+        VALUES(@activity,@party,@UserNo,SYSUTCDATETIME(),CASE WHEN @Denied=0 THEN @Latitude END,CASE WHEN @Denied=0 THEN @Longitude END,
+               CASE WHEN @Denied=0 THEN @AccuracyMeters END,@Denied,N'web',@note);
+    END
+    ELSE IF @Action=N'checkout'
+    BEGIN
+        SELECT TOP(1) @visit=ID FROM dbo.TblCrmVisit WITH(UPDLOCK,HOLDLOCK) WHERE ActivityId=@activity ORDER BY ID DESC;
+        IF @visit IS NULL OR EXISTS(SELECT 1 FROM dbo.TblCrmVisit WHERE ID=@visit AND CheckOutUtc IS NOT NULL) THROW 51411,'WEB_REQUEST_CONFLICT',1;
+        UPDATE dbo.TblCrmVisit SET CheckOutUtc=SYSUTCDATETIME(),CheckOutLat=CASE WHEN @Denied=0 THEN @Latitude END,
+            CheckOutLng=CASE WHEN @Denied=0 THEN @Longitude END,CheckOutAccuracy=CASE WHEN @Denied=0 THEN @AccuracyMeters END,Source=N'web',
+            Notes=CASE WHEN @note IS NULL THEN Notes WHEN Notes IS NULL THEN @note ELSE Notes+CHAR(13)+CHAR(10)+@note END
+        WHERE ID=@visit;
+    END
+    ELSE THROW 51410,'WEB_INVALID_ENVELOPE',1;
+    SET @IsConfirmed=1;
+END
+GO
