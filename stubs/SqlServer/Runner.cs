@@ -132,9 +132,7 @@ namespace SqlServerStandIn
                     }
                     break;
                 case DeclareTableVariableStatement t:
-                    string tv = t.Body.VariableName.Value;
-                    _s.Run(null, $"DROP TABLE IF EXISTS pg_temp.\"{tv.ToLowerInvariant()}\"", null);
-                    _tableVars.Add(tv);
+                    _tableVars.Add(t.Body.VariableName.Value);
                     Generic(st);
                     break;
                 case SetVariableStatement sv: SetVariable(sv); break;
