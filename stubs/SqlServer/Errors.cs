@@ -5,7 +5,7 @@ namespace SqlServerStandIn
 {
     static class Errors
     {
-        public static SqlError From(PostgresException e)
+        public static SqlError From(PostgresException e, string sql)
         {
             string table = e.TableName, column = e.ColumnName, constraint = e.ConstraintName;
             string quoted = System.Text.RegularExpressions.Regex.Match(e.MessageText, "\"([^\"]+)\"").Groups[1].Value;
@@ -36,7 +36,8 @@ namespace SqlServerStandIn
                 "42501" => new SqlError(229, "The permission was denied: " + e.MessageText, 14),
                 _ => new SqlError(50000, e.MessageText)
             };
-            Program.Log($"PostgreSQL {e.SqlState} {e.MessageText} -> {error.Number}");
+            string statement = System.Text.RegularExpressions.Regex.Replace(sql ?? "", @"\s+", " ");
+            Program.Log($"PostgreSQL {e.SqlState} {e.MessageText} -> {error.Number}: {(statement.Length > 300 ? statement[..300] + " …" : statement)}");
             return error;
         }
     }

@@ -324,7 +324,7 @@ namespace SqlServerStandIn
                 result.Affected = rd.RecordsAffected >= 0 ? rd.RecordsAffected : result.Rows.Count;
                 return result;
             }
-            catch (PostgresException e) { throw Errors.From(e); }
+            catch (PostgresException e) { throw Errors.From(e, sql); }
             catch (InvalidOperationException e) when (c.State != System.Data.ConnectionState.Open) { throw new SqlError(10054, "A transport-level error has occurred: " + e.Message, 20); }
         }
 
