@@ -177,6 +177,7 @@ namespace SqlServerStandIn
                     if (ps.Options.HasFlag(SetOptions.NoCount)) _s.NoCount = ps.IsOn;
                     if (ps.Options.HasFlag(SetOptions.XactAbort)) _s.XactAbort = ps.IsOn;
                     if (ps.Options.HasFlag(SetOptions.FmtOnly)) _s.FmtOnly = ps.IsOn;
+                    if (ps.Options.HasFlag(SetOptions.NoBrowsetable)) _s.BrowseInfo = ps.IsOn;
                     break;
                 case SetTransactionIsolationLevelStatement iso:
                     _s.Isolation = iso.Level switch

@@ -43,7 +43,7 @@ namespace SqlServerStandIn
         public string Database { get; private set; }
         public int TranCount { get; private set; }
         public string Isolation = "READ COMMITTED";
-        public bool XactAbort, NoCount, FmtOnly;
+        public bool XactAbort, NoCount, FmtOnly, BrowseInfo;
         /// <summary>The table and columns of the INSERT BULK whose rows the next bulk load message brings.</summary>
         public (string Table, List<string> Columns)? PendingBulk;
         long _tranId;
@@ -178,7 +178,7 @@ namespace SqlServerStandIn
         {
             if (TranCount > 0) EndTransaction(false);
             foreach (var c in _pg.Values) Execute(c, "DISCARD ALL", null);
-            XactAbort = NoCount = FmtOnly = false;
+            XactAbort = NoCount = FmtOnly = BrowseInfo = false;
             Isolation = "READ COMMITTED";
             Database = _loginDatabase;
         }
@@ -283,7 +283,7 @@ namespace SqlServerStandIn
             if (guard) Execute(c, "SAVEPOINT standin_statement", null);
             try
             {
-                var r = Execute(c, sql, args, names);
+                var r = Execute(c, sql, args, names, BrowseInfo);
                 if (guard) Execute(c, "RELEASE SAVEPOINT standin_statement", null);
                 return r;
             }
@@ -299,13 +299,13 @@ namespace SqlServerStandIn
             }
         }
 
-        static PgResult Execute(NpgsqlConnection c, string sql, IList<object> args, IList<string> names = null)
+        static PgResult Execute(NpgsqlConnection c, string sql, IList<object> args, IList<string> names = null, bool browse = false)
         {
             using var cmd = new NpgsqlCommand(sql, c);
             if (args != null) foreach (var a in args) cmd.Parameters.Add(Parameter(a));
             try
             {
-                using var rd = cmd.ExecuteReader();
+                using var rd = cmd.ExecuteReader(browse ? System.Data.CommandBehavior.KeyInfo : System.Data.CommandBehavior.Default);
                 var result = new PgResult();
                 do
                 {
@@ -320,6 +320,13 @@ namespace SqlServerStandIn
                         result.Rows.Add(row);
                     }
                     for (int i = 0; i < rd.FieldCount; i++) Describe(result.Columns[i], rd.GetDataTypeName(i), rd.GetFieldType(i), result.Rows, i);
+                    if (browse)
+                        foreach (var (col, info) in result.Columns.Zip(rd.GetColumnSchema()))
+                            if (info.BaseTableName != null && info.BaseColumnName != null)
+                            {
+                                (col.BaseSchema, col.BaseTable, col.BaseColumn) = (info.BaseSchemaName, info.BaseTableName, info.BaseColumnName);
+                                (col.Key, col.Identity, col.Nullable) = (info.IsKey == true, info.IsIdentity == true || info.IsAutoIncrement == true, info.AllowDBNull != false);
+                            }
                 } while (rd.NextResult());
                 result.Affected = rd.RecordsAffected >= 0 ? rd.RecordsAffected : result.Rows.Count;
                 return result;

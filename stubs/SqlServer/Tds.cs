@@ -72,6 +72,9 @@ namespace SqlServerStandIn
         public byte Type;       // TDS type: 0x26 INTN, 0x68 BITN, 0x6D FLTN, 0x6A DECIMALN, 0x6F DATETIMEN, 0x28 DATEN, 0x29 TIMEN, 0x2B DATETIMEOFFSETN, 0x24 GUID, 0xE7 NVARCHAR, 0xA5 VARBINARY
         public int Size;        // INTN/FLTN bytes; NVARCHAR/VARBINARY max bytes (0xFFFF = max)
         public byte Precision = 38, Scale;
+        // Browse information (SET NO_BROWSETABLE ON, asked by SqlCommandBuilder): the base table and column, key, identity.
+        public string BaseSchema, BaseTable, BaseColumn;
+        public bool Key, Identity, Nullable = true;
     }
 
     /// <summary>Builds a reply: tokens written into one buffer, sent as one message.</summary>
@@ -115,10 +118,34 @@ namespace SqlServerStandIn
             Write((byte)0x81); Write((ushort)cols.Count);
             foreach (var c in cols)
             {
-                Write(0u); Write((ushort)0x09); // user type; nullable, updateable unknown
+                // user type; flags: nullable, updateable (0x08, unknown; an identity is read-only), identity
+                Write(0u); Write((ushort)((c.Nullable ? 1 : 0) | (c.Identity ? 0x10 : 0x08)));
                 TypeInfo(c);
                 BVarChar(c.Name);
             }
+            if (cols.Any(c => c.BaseTable != null)) BrowseInfo(cols);
+        }
+
+        /// <summary>TABNAME and COLINFO: each column's base table (schema.table) and column, and which are keys.</summary>
+        void BrowseInfo(IList<Column> cols)
+        {
+            var tables = cols.Where(c => c.BaseTable != null).Select(c => (c.BaseSchema, c.BaseTable)).Distinct().ToList();
+            Token(0xA4, w =>
+            {
+                foreach (var (schema, table) in tables) { w.Write((byte)2); w.UsVarChar(schema ?? "dbo"); w.UsVarChar(table); }
+            });
+            Token(0xA5, w =>
+            {
+                for (int i = 0; i < cols.Count; i++)
+                {
+                    var c = cols[i];
+                    bool renamed = c.BaseColumn != null && !c.BaseColumn.Equals(c.Name, StringComparison.OrdinalIgnoreCase);
+                    w.Write((byte)(i + 1));
+                    w.Write((byte)(c.BaseTable == null ? 0 : tables.IndexOf((c.BaseSchema, c.BaseTable)) + 1));
+                    w.Write((byte)((c.BaseTable == null ? 0x04 : 0) | (c.Key ? 0x08 : 0) | (renamed ? 0x20 : 0)));
+                    if (renamed) w.BVarChar(c.BaseColumn);
+                }
+            });
         }
 
         public void TypeInfo(Column c)
