@@ -190,6 +190,27 @@ namespace SqlServerStandIn
                 case SetCommandStatement or SetErrorLevelStatement or SetTextSizeStatement: break; // DATEFORMAT, LOCK_TIMEOUT, DEADLOCK_PRIORITY …
                 case ProcedureStatementBody pb when st is CreateProcedureStatement or AlterProcedureStatement or CreateOrAlterProcedureStatement: SaveProcedure(pb); break;
                 case DropProcedureStatement dp: foreach (var o in dp.Objects) DropProcedure(o, dp.IsIfExists); break;
+                case DeclareCursorStatement dc: _cursors[dc.Name.Value] = (dc.CursorDefinition.Select, null, 0); break;
+                case OpenCursorStatement oc:
+                    {
+                        var (select, _, _) = Cursor(oc.Cursor);
+                        _cursors[oc.Cursor.Name.Identifier.Value] = (select, Run(PgGenerator.Statement(select, Context())).Rows, 0);
+                        break;
+                    }
+                case FetchCursorStatement fc:
+                    {
+                        var (select, rows, next) = Cursor(fc.Cursor);
+                        if (fc.FetchType != null && fc.FetchType.Orientation is not (FetchOrientation.Next or FetchOrientation.None))
+                            throw new UnsupportedSqlException(16911, "FETCH " + fc.FetchType.Orientation, "fetch: The fetch type can be used only with scrollable cursors.");
+                        if (rows == null) throw new SqlError(16917, "Cursor is not open.");
+                        _fetchStatus = next < rows.Count ? 0 : -1;
+                        if (_fetchStatus == 0)
+                            for (int i = 0; i < fc.IntoVariables.Count; i++) Assign(fc.IntoVariables[i].Name, rows[next][i]);
+                        _cursors[fc.Cursor.Name.Identifier.Value] = (select, rows, next + 1);
+                        break;
+                    }
+                case CloseCursorStatement cc: _cursors[cc.Cursor.Name.Identifier.Value] = (Cursor(cc.Cursor).Select, null, 0); break;
+                case DeallocateCursorStatement dac: Cursor(dac.Cursor); _cursors.Remove(dac.Cursor.Name.Identifier.Value); break;
                 case InsertBulkStatement ib:
                     _s.PendingBulk = (Name(ib.To), ib.ColumnDefinitions.Select(c => c.Column.ColumnIdentifier.Value).ToList());
                     break;
@@ -198,6 +219,14 @@ namespace SqlServerStandIn
                 default: Generic(st); break;
             }
         }
+
+        /// <summary>A cursor: its query, the rows OPEN read (null while closed) and the next row FETCH gives.</summary>
+        readonly Dictionary<string, (SelectStatement Select, List<object[]> Rows, int Next)> _cursors = new(StringComparer.OrdinalIgnoreCase);
+        int _fetchStatus = -1;
+
+        (SelectStatement Select, List<object[]> Rows, int Next) Cursor(CursorId id) =>
+            id.Name.Identifier != null && _cursors.TryGetValue(id.Name.Identifier.Value, out var c) ? c
+                : throw new SqlError(16916, $"A cursor with the name '{id.Name.Identifier?.Value}' does not exist.");
 
         void NoTransaction(string what)
         {
@@ -255,7 +284,7 @@ namespace SqlServerStandIn
                 "@@ROWCOUNT" => _rowCount,
                 "@@TRANCOUNT" => _s.TranCount,
                 "@@ERROR" => _error,
-                "@@FETCH_STATUS" => -1,
+                "@@FETCH_STATUS" => _fetchStatus,
                 "@@NESTLEVEL" => _nest,
                 "ERROR_MESSAGE()" => _caught?.Message,
                 "ERROR_NUMBER()" => _caught?.Number,

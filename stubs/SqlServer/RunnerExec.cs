@@ -72,6 +72,11 @@ namespace SqlServerStandIn
                         return RunScope("", () => RunText(text), decls, args.Skip(2).ToList());
                     }
                 case "sp_getapplock": return GetAppLock(args);
+                case "sp_set_session_context": // SESSION_CONTEXT() reads tsql.session_context (the generator's setup) by backend
+                    _s.Run(null, "INSERT INTO tsql.session_context VALUES (pg_backend_pid(), $1, $2) ON CONFLICT (pid, key) DO UPDATE SET value = excluded.value",
+                        new object[] { Text(Named(args, "@key", 0)), Text(Named(args, "@value", 1)) });
+                    return 0;
+                case "sp_refreshview": return 0; // PostgreSQL's views follow their tables
                 case "sp_tablecollations_100": // SqlBulkCopy: the target's columns, no collation to name
                     {
                         var r = Run(PgGenerator.Statement(Parse("SELECT TOP (0) * FROM " + Text(args[0].Value)), Context()));

@@ -177,7 +177,11 @@ namespace SqlServerStandIn
         void Reset()
         {
             if (TranCount > 0) EndTransaction(false);
-            foreach (var c in _pg.Values) Execute(c, "DISCARD ALL", null);
+            foreach (var c in _pg.Values)
+            {
+                Execute(c, "DISCARD ALL", null);
+                Execute(c, "DELETE FROM tsql.session_context WHERE pid = pg_backend_pid()", null);
+            }
             XactAbort = NoCount = FmtOnly = BrowseInfo = false;
             Isolation = "READ COMMITTED";
             Database = _loginDatabase;
@@ -224,6 +228,7 @@ namespace SqlServerStandIn
             if (_pg.TryGetValue(datname, out var c)) return c;
             c = Open(datname);
             Setup(c);
+            Execute(c, "DELETE FROM tsql.session_context WHERE pid = pg_backend_pid()", null); // left by an earlier backend of this pid
             _pg[datname] = c;
             return c;
         }
