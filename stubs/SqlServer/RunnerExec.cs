@@ -259,8 +259,12 @@ namespace SqlServerStandIn
                         new object[] { source + "_log", path, "L", null, 0L, 2199023255552L, 2L });
                     break;
                 case RestoreStatementKind.HeaderOnly:
-                    SendRows(new[] { "BackupName", "BackupType", "DatabaseName", "BackupStartDate", "BackupFinishDate", "Position" },
-                        new object[] { source, 1, source, File.GetLastWriteTime(path), File.GetLastWriteTime(path), 1 });
+                    {
+                        var (when, size) = (File.GetLastWriteTime(path), new FileInfo(path).Length);
+                        SendRows(new[] { "BackupName", "BackupType", "DatabaseName", "BackupStartDate", "BackupFinishDate", "Position", "HasBackupChecksums",
+                                "Compressed", "BackupSize", "CompressedBackupSize", "SoftwareVersionMajor", "IsCopyOnly", "Collation", "RecoveryModel" },
+                            new object[] { source, 1, source, when, when, 1, true, false, size, size, 16, true, "Arabic_CI_AS", "FULL" });
+                    }
                     break;
                 case RestoreStatementKind.Database:
                     NoTransaction("RESTORE DATABASE");
@@ -283,7 +287,7 @@ namespace SqlServerStandIn
             for (int i = 0; i < names.Length; i++)
             {
                 object v = rows.Select(x => x[i]).FirstOrDefault(x => x != null);
-                (r.Columns[i].Type, r.Columns[i].Size) = v switch { int => ((byte)0x26, 4), long => ((byte)0x26, 8), DateTime => ((byte)0x6F, 8), _ => ((byte)0xE7, 0xFFFF) };
+                (r.Columns[i].Type, r.Columns[i].Size) = v switch { int => ((byte)0x26, 4), long => ((byte)0x26, 8), bool => ((byte)0x68, 1), DateTime => ((byte)0x6F, 8), _ => ((byte)0xE7, 0xFFFF) };
             }
             Send(r);
             _w.Done(_done, Tds.DoneMore | Tds.DoneCount, 0xC1, rows.Length);
