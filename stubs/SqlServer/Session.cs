@@ -64,7 +64,7 @@ namespace SqlServerStandIn
                     var w = Output = new TokenWriter();
                     try
                     {
-                        if ((status & 0x08) != 0) Reset();
+                        if ((status & 0x18) != 0) Reset(); // RESETCONNECTION (SKIPTRAN): a pooled connection taken again
                         Request(type, data, w);
                     }
                     catch (Exception e) when (e is not (IOException or InvalidDataException or SocketException))
