@@ -35,15 +35,14 @@ namespace SqlServerStandIn.Translation
                 case ConvertCall cv: return Cast(cv.Parameter, TypeMap.From(cv.DataType), cv.Style, false);
                 case TryCastCall tc: return Cast(tc.Parameter, TypeMap.From(tc.DataType), null, true);
                 case TryConvertCall tv: return Cast(tv.Parameter, TypeMap.From(tv.DataType), tv.Style, true);
-                case IIfCall ii: return "CASE WHEN " + Bool(ii.Predicate) + " THEN " + Expr(ii.ThenExpression) + " ELSE " + Expr(ii.ElseExpression) + " END";
-                case CoalesceExpression co: return "COALESCE(" + string.Join(", ", co.Expressions.Select(x => Expr(x))) + ")";
+                case IIfCall ii: return Case(new[] { Bool(ii.Predicate) }, new[] { ii.ThenExpression }, ii.ElseExpression);
+                case CoalesceExpression co: return "COALESCE(" + string.Join(", ", Results(co.Expressions)) + ")";
                 case NullIfExpression ni: return "NULLIF(" + Expr(ni.FirstExpression) + ", " + Expr(ni.SecondExpression, IsParam(ni.SecondExpression) && !IsLiteralOrParam(ni.FirstExpression)) + ")";
                 case SearchedCaseExpression sc:
-                    return "CASE" + string.Concat(sc.WhenClauses.Select(w => " WHEN " + Bool(w.WhenExpression) + " THEN " + Expr(w.ThenExpression)))
-                        + (sc.ElseExpression != null ? " ELSE " + Expr(sc.ElseExpression) : "") + " END";
+                    return Case(sc.WhenClauses.Select(w => Bool(w.WhenExpression)).ToList(), sc.WhenClauses.Select(w => w.ThenExpression).ToList(), sc.ElseExpression);
                 case SimpleCaseExpression si:
-                    return "CASE " + Expr(si.InputExpression) + string.Concat(si.WhenClauses.Select(w => " WHEN " + Expr(w.WhenExpression, IsParam(w.WhenExpression)) + " THEN " + Expr(w.ThenExpression)))
-                        + (si.ElseExpression != null ? " ELSE " + Expr(si.ElseExpression) : "") + " END";
+                    var input = Expr(si.InputExpression);
+                    return Case(si.WhenClauses.Select(w => input + " = " + Expr(w.WhenExpression, !IsLiteralOrParam(si.InputExpression))).ToList(), si.WhenClauses.Select(w => w.ThenExpression).ToList(), si.ElseExpression);
                 case ParameterlessCall pc: return Parameterless(pc.ParameterlessCallType);
                 case LeftFunctionCall l: return "tsql.left(" + Expr(l.Parameters[0]) + ", " + Expr(l.Parameters[1]) + ")";
                 case RightFunctionCall r2: return "tsql.right(" + Expr(r2.Parameters[0]) + ", " + Expr(r2.Parameters[1]) + ")";
@@ -52,6 +51,41 @@ namespace SqlServerStandIn.Translation
                 case AtTimeZoneCall tz: return "(" + Expr(tz.DateValue) + " AT TIME ZONE " + Expr(tz.TimeZone) + ")";
             }
             throw Unsupported(e);
+        }
+
+        static bool IsNumberLiteral(ScalarExpression e) => e switch
+        {
+            IntegerLiteral or NumericLiteral => true,
+            UnaryExpression { UnaryExpressionType: UnaryExpressionType.Negative } u => IsNumberLiteral(u.Expression),
+            ParenthesisExpression p => IsNumberLiteral(p.Expression),
+            _ => false
+        };
+
+        /// <summary>The results of CASE / IIF / ISNULL / COALESCE: where one of them isn't a literal, number literals are
+        /// written as untyped literals so that they take that one's type (0 beside a bit column is false, beside text '0').</summary>
+        List<string> Results(IList<ScalarExpression> results)
+        {
+            var typed = results.Any(r => r != null && !(r is Literal) && !IsNumberLiteral(r));
+            return results.Select(r => typed && IsNumberLiteral(r) ? Lit(NumberText(r)) : Expr(r)).ToList();
+        }
+
+        static string NumberText(ScalarExpression e) => e switch
+        {
+            UnaryExpression u => "-" + NumberText(u.Expression),
+            ParenthesisExpression p => NumberText(p.Expression),
+            Literal l => l.Value,
+            _ => ""
+        };
+
+        string Case(IList<string> whens, IList<ScalarExpression> thens, ScalarExpression els)
+        {
+            var all = thens.ToList();
+            if (els != null) all.Add(els);
+            var r = Results(all);
+            var sb = new System.Text.StringBuilder("CASE");
+            for (int i = 0; i < whens.Count; i++) sb.Append(" WHEN ").Append(whens[i]).Append(" THEN ").Append(r[i]);
+            if (els != null) sb.Append(" ELSE ").Append(r[r.Count - 1]);
+            return sb.Append(" END").ToString();
         }
 
         string Global(string name)
@@ -264,7 +298,7 @@ namespace SqlServerStandIn.Translation
                     return "hashtext(concat_ws('|', " + (args.Count == 1 && args[0] is ColumnReferenceExpression { ColumnType: ColumnType.Wildcard } ? "*" : All()) + "))";
 
                 // null handling
-                case "ISNULL": return "tsql.isnull(" + A(0) + ", " + A(1) + ")";
+                case "ISNULL": return "tsql.isnull(" + string.Join(", ", Results(args)) + ")";
 
                 // strings
                 case "LEN": return "tsql.len(" + A(0) + ")";
@@ -366,6 +400,8 @@ namespace SqlServerStandIn.Translation
                 case "GREATEST": return "GREATEST(" + All() + ")";
                 case "LEAST": return "LEAST(" + All() + ")";
                 case "COMPRESS": return A(0);
+                case "CRYPT_GEN_RANDOM": return "tsql.crypt_gen_random(" + A(0) + ")";
+                case "DATABASE_PRINCIPAL_ID": return "tsql.database_principal_id(" + (args.Count > 0 ? A(0) : "NULL") + ")";
                 case "HASHBYTES": return "tsql.hashbytes(" + A(0) + ", " + A(1) + ")";
             }
             throw new UnsupportedSqlException(195, name, "'" + name + "' is not a recognized built-in function name.");

@@ -60,6 +60,7 @@ namespace SqlServerStandIn.Translation
         public string Pg;        // PostgreSQL type for columns
         public string PgCast;    // PostgreSQL type for casts of values (no length)
         public bool IsString;
+        public bool IsRowVersion;   // filled on insert and on every update (trigger)
 
         public static TypeMap FromText(string t)
         {
@@ -105,7 +106,8 @@ namespace SqlServerStandIn.Translation
                 case "char": case "varchar": case "nchar": case "nvarchar": case "text": case "ntext": case "sysname":
                 case "xml": case "character": case "national":
                     m.Pg = "citext"; m.IsString = true; break;
-                case "binary": case "varbinary": case "image": case "rowversion": case "timestamp": m.Pg = "bytea"; break;
+                case "binary": case "varbinary": case "image": m.Pg = "bytea"; break;
+                case "rowversion": case "timestamp": m.Pg = "bytea"; m.IsRowVersion = true; break;
                 case "uniqueidentifier": m.Pg = "uuid"; break;
                 case "sql_variant": case "hierarchyid": case "geography": case "geometry": m.Pg = "text"; m.IsString = true; break;
                 default: throw new UnsupportedSqlException(2715, "type " + name, "Column, parameter, or variable: cannot find data type " + name + ".");
@@ -195,6 +197,7 @@ namespace SqlServerStandIn.Translation
         /// other side (so a string compares with an int or date column as SQL Server converts it): bind them untyped.</summary>
         string Param(string name, bool bare)
         {
+            if (locals != null && locals.TryGetValue(name, out var local)) return local;
             if (!ctx.Variables.TryGetValue(name, out var type))
                 throw new UnsupportedSqlException(137, name, "Must declare the scalar variable \"" + name + "\".");
             var m = TypeMap.FromText(type);

@@ -100,7 +100,9 @@ namespace SqlServerStandIn.Translation
             if (s.ForClause != null) throw Unsupported(s.ForClause, "FOR " + s.ForClause.GetType().Name);
             var sb = new System.Text.StringBuilder("SELECT ");
             if (s.UniqueRowFilter == UniqueRowFilter.Distinct) sb.Append("DISTINCT ");
-            sb.Append(string.Join(", ", s.SelectElements.Select(SelectElement)));
+            var bare = bareSelectList;
+            bareSelectList = false;
+            sb.Append(string.Join(", ", s.SelectElements.Select(e => SelectElement(e, bare))));
             sb.Append(FromWhere(s.FromClause, s.WhereClause));
             if (s.GroupByClause != null)
             {
@@ -136,19 +138,24 @@ namespace SqlServerStandIn.Translation
             return sb;
         }
 
-        string SelectElement(SelectElement e)
+        /// <summary>Set for the select list of INSERT … SELECT: PostgreSQL gives its bare parameters the target columns' types.</summary>
+        bool bareSelectList;
+
+        string SelectElement(SelectElement e) => SelectElement(e, false);
+
+        string SelectElement(SelectElement e, bool bare)
         {
             switch (e)
             {
                 case SelectScalarExpression s:
-                    var x = Expr(s.Expression);
+                    var x = Expr(s.Expression, bare);
                     return s.ColumnName != null ? x + " AS " + Q(s.ColumnName.Value) : x;
                 case SelectStarExpression star:
                     return star.Qualifier == null ? "*" : string.Join(".", star.Qualifier.Identifiers.Select(i => Q(i.Value))) + ".*";
                 case SelectSetVariable v:
                     if (v.AssignmentKind != AssignmentKind.Equals) throw Unsupported(v, "SELECT @v " + v.AssignmentKind);
                     Cmd.AssignVariables.Add(v.Variable.Name);
-                    return Expr(v.Expression);
+                    return Expr(v.Expression) + (locals != null ? " AS \"c" + Cmd.AssignVariables.Count + "\"" : "");
             }
             throw Unsupported(e);
         }

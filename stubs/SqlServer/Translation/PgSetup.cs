@@ -49,10 +49,40 @@ BEGIN
   END LOOP;
 END $$;
 
+-- Text that holds numbers compares with and computes with numbers, and is stored into number, date and bit
+-- columns, as SQL Server converts it ('' reads as 0).
+CREATE OR REPLACE FUNCTION tsql.num(citext) RETURNS numeric LANGUAGE sql IMMUTABLE STRICT AS
+  $f$SELECT CASE WHEN btrim($1::text) = '' THEN 0 ELSE btrim($1::text)::numeric END$f$;
+DO $$
+DECLARE t text; o record; f text;
+BEGIN
+  FOREACH t IN ARRAY ARRAY['integer', 'bigint', 'smallint', 'numeric'] LOOP
+    FOR o IN SELECT * FROM (VALUES ('=', 'eq'), ('<>', 'ne'), ('<', 'lt'), ('>', 'gt'), ('<=', 'le'), ('>=', 'ge'), ('+', 'add'), ('-', 'sub'), ('*', 'mul'), ('/', 'div')) AS v(op, n) LOOP
+      f := format('tsql.%s_ct_%s', o.n, replace(t, ' ', '_'));
+      EXECUTE format('CREATE OR REPLACE FUNCTION %s(citext, %s) RETURNS %s LANGUAGE sql IMMUTABLE AS %L', f, t,
+                     CASE WHEN o.n IN ('add', 'sub', 'mul', 'div') THEN 'numeric' ELSE 'boolean' END, format('SELECT tsql.num($1) %s $2', o.op));
+      IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = o.op AND oprleft = 'citext'::regtype AND oprright = t::regtype) THEN
+        EXECUTE format('CREATE OPERATOR public.%s (LEFTARG = citext, RIGHTARG = %s, FUNCTION = %s)', o.op, t, f);
+      END IF;
+      f := format('tsql.%s_tc_%s', o.n, replace(t, ' ', '_'));
+      EXECUTE format('CREATE OR REPLACE FUNCTION %s(%s, citext) RETURNS %s LANGUAGE sql IMMUTABLE AS %L', f, t,
+                     CASE WHEN o.n IN ('add', 'sub', 'mul', 'div') THEN 'numeric' ELSE 'boolean' END, format('SELECT $1 %s tsql.num($2)', o.op));
+      IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = o.op AND oprleft = t::regtype AND oprright = 'citext'::regtype) THEN
+        EXECUTE format('CREATE OPERATOR public.%s (LEFTARG = %s, RIGHTARG = citext, FUNCTION = %s)', o.op, t, f);
+      END IF;
+    END LOOP;
+  END LOOP;
+  FOREACH t IN ARRAY ARRAY['integer', 'bigint', 'smallint', 'numeric', 'double precision', 'real', 'boolean', 'date', 'timestamp without time zone', 'time without time zone', 'uuid'] LOOP
+    IF NOT EXISTS (SELECT 1 FROM pg_cast WHERE castsource = 'citext'::regtype AND casttarget = t::regtype) THEN
+      EXECUTE format('CREATE CAST (citext AS %s) WITH INOUT AS ASSIGNMENT', t);
+    END IF;
+  END LOOP;
+END $$;
+
 -- built-in functions
 CREATE OR REPLACE FUNCTION tsql.isnull(anycompatible, anycompatible) RETURNS anycompatible LANGUAGE sql IMMUTABLE AS 'SELECT COALESCE($1, $2)';
 CREATE OR REPLACE FUNCTION tsql.isnull(boolean, integer) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT COALESCE($1, $2 <> 0)';
-CREATE OR REPLACE FUNCTION tsql.isnull(citext, anynonarray) RETURNS citext LANGUAGE sql IMMUTABLE AS 'SELECT COALESCE($1, $2::text::citext)';
+DROP FUNCTION IF EXISTS tsql.isnull(citext, anynonarray);
 CREATE OR REPLACE FUNCTION tsql.getdate() RETURNS timestamp(3) LANGUAGE sql STABLE AS 'SELECT statement_timestamp()::timestamp(3)';
 CREATE OR REPLACE FUNCTION tsql.to_bit(anyelement) RETURNS boolean LANGUAGE sql IMMUTABLE AS $f$
   SELECT CASE WHEN $1 IS NULL THEN NULL
@@ -127,6 +157,16 @@ EXCEPTION WHEN others THEN RETURN NULL;
 END $f$;
 CREATE OR REPLACE FUNCTION tsql.hashbytes(text, text) RETURNS bytea LANGUAGE sql IMMUTABLE AS $f$
   SELECT CASE upper($1) WHEN 'MD5' THEN decode(md5(convert_to($2, 'UTF16LE')), 'hex') WHEN 'SHA2_512' THEN sha512(convert_to($2, 'UTF8')) ELSE sha256(convert_to($2, 'UTF8')) END $f$;
+
+CREATE OR REPLACE FUNCTION tsql.crypt_gen_random(integer) RETURNS bytea LANGUAGE sql VOLATILE AS
+  $f$SELECT decode(string_agg(lpad(to_hex(floor(random() * 256)::int), 2, '0'), ''), 'hex') FROM generate_series(1, $1)$f$;
+CREATE SEQUENCE IF NOT EXISTS tsql.rowversion;
+CREATE OR REPLACE FUNCTION tsql.next_rowversion() RETURNS bytea LANGUAGE sql VOLATILE AS $f$SELECT int8send(nextval('tsql.rowversion'))$f$;
+CREATE OR REPLACE FUNCTION tsql.bump_rowversion() RETURNS trigger LANGUAGE plpgsql AS $f$
+BEGIN
+  NEW := jsonb_populate_record(NEW, jsonb_build_object(TG_ARGV[0], '\x' || encode(tsql.next_rowversion(), 'hex')));
+  RETURN NEW;
+END $f$;
 
 -- dates (datepart names already normalised by the generator)
 CREATE OR REPLACE FUNCTION tsql.dateadd(text, double precision, timestamp) RETURNS timestamp LANGUAGE sql IMMUTABLE AS $f$
@@ -423,6 +463,8 @@ CREATE OR REPLACE FUNCTION tsql.has_perms_by_name(text, text, text, text DEFAULT
 CREATE OR REPLACE FUNCTION tsql.user_name(integer DEFAULT NULL) RETURNS citext LANGUAGE sql STABLE AS $f$
   SELECT session_user::citext $f$;
 CREATE OR REPLACE FUNCTION tsql.user_name(text) RETURNS citext LANGUAGE sql STABLE AS 'SELECT session_user::citext';
+CREATE OR REPLACE FUNCTION tsql.database_principal_id(text DEFAULT NULL) RETURNS integer LANGUAGE sql STABLE AS $f$
+  SELECT CASE WHEN $1 IS NULL OR lower($1) = 'dbo' THEN 1 WHEN lower($1) = 'public' THEN 0 ELSE (SELECT oid::int FROM pg_roles WHERE rolname = $1) END $f$;
 CREATE OR REPLACE FUNCTION tsql.suser_id() RETURNS integer LANGUAGE sql STABLE AS $f$
   SELECT CASE WHEN rolsuper THEN 1 ELSE oid::int END FROM pg_roles WHERE rolname = session_user $f$;
 CREATE OR REPLACE FUNCTION tsql.session_context(text) RETURNS text LANGUAGE sql STABLE AS $f$

@@ -38,6 +38,13 @@ namespace SqlServerStandIn.Translation
                 case DbccStatement dbcc when dbcc.Command == DbccCommand.CheckIdent:
                     var lits = dbcc.Literals.Select(l => l.Value switch { Literal lt => lt.Value, ColumnReferenceExpression cr => NameText(cr.MultiPartIdentifier), _ => l.Name }).ToList();
                     return "SELECT tsql.checkident(" + Lit(lits.Count > 0 ? lits[0] : null) + ", " + (lits.Count > 2 && long.TryParse(lits[2], out var seed) ? seed.ToString() : "NULL") + ")";
+                case CreateFunctionStatement cf: return Function(cf, false);
+                case AlterFunctionStatement af: return Function(af, true);
+                case CreateOrAlterFunctionStatement caf: return Function(caf, true);
+                case DropFunctionStatement df: return "DROP FUNCTION " + (df.IsIfExists ? "IF EXISTS " : "") + string.Join(", ", df.Objects.Select(Obj));
+                // Permissions and principals: the login is a superuser of its own cluster; nothing to do.
+                case SecurityStatement: case RoleStatement: case UserStatement: case AlterAuthorizationStatement:
+                    return "SELECT 1 WHERE false";
                 case CreateSequenceStatement seq: return "CREATE SEQUENCE " + Obj(seq.Name);
             }
             throw Unsupported(s);
@@ -103,6 +110,7 @@ namespace SqlServerStandIn.Translation
                         : " VALUES " + string.Join(", ", v.RowValues.Select(r => "(" + string.Join(", ", r.ColumnValues.Select(x => Expr(x, true))) + ")"));
                     break;
                 case SelectInsertSource ss:
+                    bareSelectList = ss.Select is QuerySpecification;
                     sql += " " + Query(ss.Select);
                     break;
                 default: throw Unsupported(i.InsertSource, "INSERT … EXEC");
@@ -176,25 +184,116 @@ namespace SqlServerStandIn.Translation
             return string.Join(", ", cols.Zip(values, (c, v) => c + " = " + v));
         }
 
+        /// <summary>The FROM clause without the target table, when the target is reached through inner and cross joins only;
+        /// the join conditions that led to it go to <paramref name="conds"/>.</summary>
+        bool DetachFrom(FromClause from, NamedTableReference target, out string rest, out List<string> conds)
+        {
+            var cs = new List<string>();
+            conds = cs;
+            rest = null;
+            bool Contains(TableReference t) => t switch
+            {
+                NamedTableReference n => ReferenceEquals(n, target),
+                JoinParenthesisTableReference p => Contains(p.Join),
+                JoinTableReference j => Contains(j.FirstTableReference) || Contains(j.SecondTableReference),
+                _ => false
+            };
+            // null: nothing is left of t; throws when the target is on the outer side of a join
+            string Detach(TableReference t)
+            {
+                switch (t)
+                {
+                    case NamedTableReference n when ReferenceEquals(n, target): return null;
+                    case JoinParenthesisTableReference p:
+                        var inner = Detach(p.Join);
+                        return inner == null ? null : "(" + inner + ")";
+                    case QualifiedJoin j when j.QualifiedJoinType == QualifiedJoinType.Inner:
+                    case UnqualifiedJoin u when u.UnqualifiedJoinType == UnqualifiedJoinType.CrossJoin:
+                        var jt = (JoinTableReference)t;
+                        var leftHas = Contains(jt.FirstTableReference);
+                        var kept = Detach(leftHas ? jt.FirstTableReference : jt.SecondTableReference);
+                        var other = TableRef(leftHas ? jt.SecondTableReference : jt.FirstTableReference);
+                        if (t is QualifiedJoin qj) cs.Add("(" + Bool(qj.SearchCondition) + ")");
+                        if (kept == null) return other;
+                        return leftHas ? kept + " CROSS JOIN " + other : other + " CROSS JOIN " + kept;
+                }
+                throw new InvalidOperationException("outer");
+            }
+            var home = from.TableReferences.FirstOrDefault(Contains);
+            if (home == null) return false;
+            var saved = Cmd.Parameters.Count;
+            var parts = new List<string>();
+            try
+            {
+                foreach (var t in from.TableReferences)
+                {
+                    if (!ReferenceEquals(t, home)) parts.Add(TableRef(t));
+                    else { var d = Detach(t); if (d != null) parts.Add(d); }
+                }
+            }
+            catch (InvalidOperationException)
+            {
+                // Parameters named while trying are dropped with the text.
+                Cmd.Parameters.RemoveRange(saved, Cmd.Parameters.Count - saved);
+                cs.Clear();
+                return false;
+            }
+            rest = string.Join(", ", parts);
+            return true;
+        }
+
+        static bool ReadsColumns(TSqlFragment f)
+        {
+            var v = new ColumnFinder();
+            f.Accept(v);
+            return v.Found;
+        }
+
+        sealed class ColumnFinder : TSqlFragmentVisitor
+        {
+            public bool Found;
+            public override void Visit(ColumnReferenceExpression node) => Found = true;
+        }
+
         string Update(UpdateStatement st)
         {
             var u = st.UpdateSpecification;
             var ctes = Ctes(st.WithCtesAndXmlNamespaces);
             var found = FindTarget(u.Target, u.FromClause);
             string sql;
-            if (found != null)
+            List<string> conds = null;
+            string rest = null;
+            if (found != null && DetachFrom(u.FromClause, found, out rest, out conds))
             {
-                // The target is a table of the FROM clause: each of its rows takes the values of its first joined row.
+                // The target stands in the FROM clause on the inner side of its joins: PostgreSQL's UPDATE … FROM the other tables.
+                var alias = found.Alias != null ? " AS " + Q(found.Alias.Value) : "";
+                sql = "UPDATE " + Obj(found.SchemaObject) + alias + " SET " + Assignments(u.SetClauses, out _, out _);
+                var where = conds.ToList();
+                if (u.WhereClause != null) where.Add("(" + Bool(u.WhereClause.SearchCondition) + ")");
+                if (u.TopRowFilter != null) throw Unsupported(u.TopRowFilter, "UPDATE TOP with FROM");
+                if (rest != "") sql += " FROM " + rest;
+                if (where.Count > 0) sql += " WHERE " + string.Join(" AND ", where);
+            }
+            else if (found != null)
+            {
+                // The target is on the outer side of a join: each of its rows takes the values of its first joined row
+                // (values that read no column are set directly, so that their parameters take the column's type).
                 var table = Obj(found.SchemaObject);
                 var alias = found.Alias != null ? Q(found.Alias.Value) : Q(found.SchemaObject.BaseIdentifier.Value);
-                var from = FromWhere(u.FromClause, u.WhereClause);
-                Assignments(u.SetClauses, out var cols, out var values);
+                var direct = u.SetClauses.Where(c => c is AssignmentSetClause a && a.Variable == null && a.AssignmentKind == AssignmentKind.Equals && !ReadsColumns(a.NewValue)).ToList();
+                var joined = u.SetClauses.Except(direct).ToList();
+                var sets = new List<string>();
+                if (direct.Count > 0) sets.Add(Assignments(direct, out _, out _));
+                if (joined.Count > 0)
+                {
+                    Assignments(joined, out var cols, out var values);
+                    var sub = "(SELECT " + string.Join(", ", values) + FromWhere(u.FromClause, null) + " WHERE " + alias + ".ctid = \"__target\".ctid"
+                        + (u.WhereClause != null ? " AND (" + Bool(u.WhereClause.SearchCondition) + ")" : "") + " LIMIT 1)";
+                    sets.Add(cols.Count == 1 ? cols[0] + " = " + sub : "(" + string.Join(", ", cols) + ") = " + sub);
+                }
                 var limit = u.TopRowFilter != null ? Top(u.TopRowFilter, false) : "";
-                sql = "UPDATE " + table + " AS \"__target\" SET (" + string.Join(", ", cols) + ") = (SELECT " + string.Join(", ", values)
-                    + FromWhere(u.FromClause, null) + " WHERE " + alias + ".ctid = \"__target\".ctid"
-                    + (u.WhereClause != null ? " AND (" + Bool(u.WhereClause.SearchCondition) + ")" : "") + " LIMIT 1)"
-                    + " WHERE \"__target\".ctid IN (SELECT " + alias + ".ctid" + from + limit + ")";
-                if (cols.Count == 1) sql = sql.Replace("SET (" + cols[0] + ") = (SELECT", "SET " + cols[0] + " = (SELECT");
+                sql = "UPDATE " + table + " AS \"__target\" SET " + string.Join(", ", sets)
+                    + " WHERE \"__target\".ctid IN (SELECT " + alias + ".ctid" + FromWhere(u.FromClause, u.WhereClause) + limit + ")";
             }
             else
             {
