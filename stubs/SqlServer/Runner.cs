@@ -37,6 +37,7 @@ namespace SqlServerStandIn
             bool failed = false;
             try { RunText(text); }
             catch (Abort) { failed = true; }
+            catch (SqlError e) { Report(e); failed = true; } // the batch does not parse
             finally { DropTableVariables(); }
             _w.Done(0xFD, failed ? Tds.DoneError : Tds.DoneFinal, 0, 0);
         }
@@ -49,8 +50,7 @@ namespace SqlServerStandIn
             {
                 var e = errors[0];
                 Program.Log($"syntax: line {e.Line}: {e.Message}");
-                Report(new SqlError(102, $"Incorrect syntax near line {e.Line}: {e.Message}", 15) { Line = e.Line });
-                throw new Abort();
+                throw new SqlError(102, e.Message, 15) { Line = e.Line };
             }
             foreach (var batch in ((TSqlScript)fragment).Batches)
             {
@@ -96,7 +96,7 @@ namespace SqlServerStandIn
             _error = e.Number;
             if (_tryDepth > 0) throw e;
             Report(e);
-            bool statementOnly = e.Number is 2627 or 2601 or 547 or 515 or 8152 or 8134 or 3902 or 3903 or 1801 or 2714 or 3701 || e.Severity <= 10;
+            bool statementOnly = e.Number is 102 or 2627 or 2601 or 547 or 515 or 8152 or 8134 or 3902 or 3903 or 1801 or 2714 or 3701 || e.Severity <= 10;
             if (_s.XactAbort || !statementOnly) throw new Abort();
         }
 
