@@ -192,10 +192,15 @@ namespace SqlServerStandIn
         /// <summary>The PostgreSQL database for a SQL Server database name (any case), or null.</summary>
         public string Resolve(string name)
         {
-            using var c = Open("master");
-            var rows = Execute(c, "SELECT datname FROM pg_database WHERE lower(datname) = lower($1) AND NOT datistemplate ORDER BY datname = $1 DESC", new object[] { name });
-            return rows.Rows.Count > 0 ? (string)rows.Rows[0][0] : null;
+            if (_resolved.TryGetValue(name, out var known)) return known;
+            const string sql = "SELECT datname FROM pg_database WHERE lower(datname) = lower($1) AND NOT datistemplate ORDER BY datname = $1 DESC";
+            PgResult rows;
+            if (_pg.TryGetValue("master", out var master)) rows = Execute(master, sql, new object[] { name });
+            else using (var c = Open("master")) rows = Execute(c, sql, new object[] { name });
+            return rows.Rows.Count > 0 ? _resolved[name] = (string)rows.Rows[0][0] : null;
         }
+        /// <summary>Names found before (three-part names look them up often); CREATE, DROP and USE look again.</summary>
+        readonly Dictionary<string, string> _resolved = new(StringComparer.OrdinalIgnoreCase);
 
         NpgsqlConnection Open(string datname)
         {
@@ -252,6 +257,7 @@ namespace SqlServerStandIn
 
         public void UseDatabase(string name, TokenWriter w)
         {
+            _resolved.Remove(name);
             string db = Resolve(name) ?? throw new SqlError(911, $"Database '{name}' does not exist. Make sure that the name is entered correctly.");
             Connection(db);
             string old = Database;
@@ -263,6 +269,7 @@ namespace SqlServerStandIn
         /// <summary>A new database, set up for the generator's SQL (unless a restore brings its own).</summary>
         public void CreateDatabase(string name, bool setup = true)
         {
+            _resolved.Remove(name);
             if (Resolve(name) != null) throw new SqlError(1801, $"Database '{name}' already exists. Choose a different database name.");
             Execute(Connection("master"), $"CREATE DATABASE \"{name.Replace("\"", "\"\"")}\"", null);
             if (setup) Connection(name);
@@ -270,10 +277,12 @@ namespace SqlServerStandIn
 
         public void DropDatabase(string name)
         {
+            _resolved.Remove(name);
             string db = Resolve(name) ?? throw new SqlError(3701, $"Cannot drop the database '{name}', because it does not exist or you do not have permission.", 11);
             if (string.Equals(db, Database, StringComparison.OrdinalIgnoreCase))
                 throw new SqlError(3702, $"Cannot drop database \"{db}\" because it is currently in use.");
             if (_pg.Remove(db, out var c)) c.Dispose();
+            _resolved.Clear();
             Execute(Connection("master"), $"DROP DATABASE \"{db.Replace("\"", "\"\"")}\" WITH (FORCE)", null);
         }
 
