@@ -187,7 +187,11 @@ namespace SqlServerStandIn
                     };
                     break;
                 case SetStatisticsStatement or SetRowCountStatement: break;
-                case SetCommandStatement or SetErrorLevelStatement or SetTextSizeStatement: break; // DATEFORMAT, LOCK_TIMEOUT, DEADLOCK_PRIORITY …
+                case SetCommandStatement sc:
+                    foreach (var lt in sc.Commands.OfType<GeneralSetCommand>().Where(g => g.CommandType == GeneralSetCommandType.LockTimeout))
+                        _s.LockTimeout = Convert.ToInt32(Eval(lt.Parameter));
+                    break; // DATEFORMAT, DEADLOCK_PRIORITY … as PostgreSQL has them
+                case SetErrorLevelStatement or SetTextSizeStatement: break;
                 case ProcedureStatementBody pb when st is CreateProcedureStatement or AlterProcedureStatement or CreateOrAlterProcedureStatement: SaveProcedure(pb); break;
                 case DropProcedureStatement dp: foreach (var o in dp.Objects) DropProcedure(o, dp.IsIfExists); break;
                 case DeclareCursorStatement dc: _cursors[dc.Name.Value] = (dc.CursorDefinition.Select, null, 0); break;

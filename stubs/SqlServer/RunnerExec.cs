@@ -1,5 +1,5 @@
 // Part of the SQL Server stand-in (see Program.cs): EXEC — sp_executesql, EXEC(@sql), the scripts' own stored
-// procedures (kept as their T-SQL in public.standin_procedures of each database, name 'schema.name' lower-cased),
+// procedures (kept as their T-SQL in the generator's tsql.modules of each database, so that OBJECT_ID sees them),
 // sp_getapplock (PostgreSQL advisory locks), BACKUP / RESTORE (pg_dump / pg_restore).
 using System.Diagnostics;
 using Microsoft.SqlServer.TransactSql.ScriptDom;
@@ -77,6 +77,7 @@ namespace SqlServerStandIn
                         new object[] { Text(Named(args, "@key", 0)), Text(Named(args, "@value", 1)) });
                     return 0;
                 case "sp_refreshview": return 0; // PostgreSQL's views follow their tables
+                case "sp_addextendedproperty" or "sp_updateextendedproperty" or "sp_dropextendedproperty": return ExtendedProperty(bare.ToLowerInvariant(), args);
                 case "sp_tablecollations_100": // SqlBulkCopy: the target's columns, no collation to name
                     {
                         var r = Run(PgGenerator.Statement(Parse("SELECT TOP (0) * FROM " + Text(args[0].Value)), Context()));
@@ -89,9 +90,10 @@ namespace SqlServerStandIn
                     _s.Run(null, "SELECT pg_advisory_unlock(hashtext(lower($1)))", new object[] { Text(Named(args, "@Resource", 0)) });
                     return 0;
             }
-            string key = (name.Contains('.') ? name[..name.LastIndexOf('.')][(name[..name.LastIndexOf('.')].LastIndexOf('.') + 1)..] : "dbo").ToLowerInvariant() + "." + bare.ToLowerInvariant();
+            var parts = name.Split('.');
+            string schema = parts.Length > 1 && parts[^2] != "" ? parts[^2] : "dbo";
             PgResult found;
-            try { found = _s.Run(null, "SELECT definition FROM public.standin_procedures WHERE name = $1", new object[] { key }); }
+            try { found = _s.Run(null, "SELECT definition FROM tsql.modules WHERE lower(schema_name) = lower($1) AND lower(name) = lower($2) AND type = 'P'", new object[] { schema, bare }); }
             catch (SqlError) { found = new PgResult(); }
             if (found.Rows.Count == 0)
             {
@@ -158,20 +160,41 @@ namespace SqlServerStandIn
         void SaveProcedure(ProcedureStatementBody pb)
         {
             var n = pb.ProcedureReference.Name;
-            string key = ((n.SchemaIdentifier?.Value ?? "dbo") + "." + n.BaseIdentifier.Value).ToLowerInvariant();
+            // Lower-cased as PostgreSQL keeps the tables' names, so that tsql.object_id finds it.
+            var key = new object[] { (n.SchemaIdentifier?.Value ?? "dbo").ToLowerInvariant(), n.BaseIdentifier.Value.ToLowerInvariant() };
             string text = string.Concat(pb.ScriptTokenStream.Skip(pb.FirstTokenIndex).Take(pb.LastTokenIndex - pb.FirstTokenIndex + 1).Select(t => t.Text));
-            _s.Run(null, "CREATE TABLE IF NOT EXISTS public.standin_procedures (name text PRIMARY KEY, definition text NOT NULL)", null);
-            if (pb is CreateProcedureStatement && _s.Run(null, "SELECT 1 FROM public.standin_procedures WHERE name = $1", new object[] { key }).Rows.Count > 0)
+            if (pb is CreateProcedureStatement && _s.Run(null, "SELECT 1 FROM tsql.modules WHERE lower(schema_name) = lower($1) AND lower(name) = lower($2)", key).Rows.Count > 0)
                 throw new SqlError(2714, $"There is already an object named '{n.BaseIdentifier.Value}' in the database.");
-            _s.Run(null, "INSERT INTO public.standin_procedures VALUES ($1, $2) ON CONFLICT (name) DO UPDATE SET definition = excluded.definition", new object[] { key, text });
+            _s.Run(null, "INSERT INTO tsql.modules (schema_name, name, type, definition) VALUES ($1, $2, 'P', $3) " +
+                "ON CONFLICT (schema_name, name) DO UPDATE SET definition = excluded.definition, modify_date = statement_timestamp()", key.Append(text).ToArray());
         }
 
         void DropProcedure(SchemaObjectName n, bool ifExists)
         {
-            string key = ((n.SchemaIdentifier?.Value ?? "dbo") + "." + n.BaseIdentifier.Value).ToLowerInvariant();
-            _s.Run(null, "CREATE TABLE IF NOT EXISTS public.standin_procedures (name text PRIMARY KEY, definition text NOT NULL)", null);
-            if (_s.Run(null, "DELETE FROM public.standin_procedures WHERE name = $1", new object[] { key }).Affected == 0 && !ifExists)
+            if (_s.Run(null, "DELETE FROM tsql.modules WHERE lower(schema_name) = lower($1) AND lower(name) = lower($2) AND type = 'P'", new object[] { n.SchemaIdentifier?.Value ?? "dbo", n.BaseIdentifier.Value }).Affected == 0 && !ifExists)
                 throw new SqlError(3701, $"Cannot drop the procedure '{n.BaseIdentifier.Value}', because it does not exist or you do not have permission.", 11, 5);
+        }
+
+        /// <summary>sp_add/update/dropextendedproperty on the generator's tsql.extended_properties: the database (class 0),
+        /// a schema (3) or an object and its column (1).</summary>
+        int ExtendedProperty(string proc, List<Arg> args)
+        {
+            object A(string n, int i) => Named(args, n, i);
+            var where = _s.Run(null, "SELECT CASE WHEN $1::text IS NULL THEN 0 WHEN $3::text IS NULL THEN 3 ELSE 1 END, " +
+                "CASE WHEN $1::text IS NULL THEN 0 WHEN $3::text IS NULL THEN tsql.schema_id($2) ELSE tsql.object_id($2 || '.' || $4) END, " +
+                "CASE WHEN $5::text IS NULL THEN 0 ELSE (SELECT attnum FROM pg_attribute WHERE attrelid = tsql.object_id($2 || '.' || $4) AND attname = lower($6)) END",
+                new[] { A("@level0type", 2), A("@level0name", 3), A("@level1type", 4), A("@level1name", 5), A("@level2type", 6), A("@level2name", 7) }.Select(Text).ToArray<object>()).Rows[0];
+            if (where[1] == null || where[2] == null) throw new SqlError(15135, "Object is invalid. Extended properties are not permitted on the object named.");
+            var key = new object[] { where[0], where[1], where[2], Text(A("@name", 0)) };
+            int changed = (int)(proc switch
+            {
+                "sp_addextendedproperty" => _s.Run(null, "INSERT INTO tsql.extended_properties VALUES ($1, $2, $3, $4, $5) ON CONFLICT DO NOTHING", key.Append(Text(A("@value", 1))).ToArray()),
+                "sp_updateextendedproperty" => _s.Run(null, "UPDATE tsql.extended_properties SET value = $5 WHERE class = $1 AND major_id = $2 AND minor_id = $3 AND name = $4", key.Append(Text(A("@value", 1))).ToArray()),
+                _ => _s.Run(null, "DELETE FROM tsql.extended_properties WHERE class = $1 AND major_id = $2 AND minor_id = $3 AND name = $4", key)
+            }).Affected;
+            if (changed == 0 && proc == "sp_addextendedproperty") throw new SqlError(15233, $"Property cannot be added. Property '{key[3]}' already exists.");
+            if (changed == 0) throw new SqlError(15217, $"Property cannot be updated or deleted. Property '{key[3]}' does not exist.");
+            return 0;
         }
 
         /// <summary>sp_getapplock on a PostgreSQL advisory lock: 0 granted, 1 granted after waiting, -1 timed out, -999 no transaction.</summary>

@@ -43,6 +43,18 @@ namespace SqlServerStandIn
         public string Database { get; private set; }
         public int TranCount { get; private set; }
         public string Isolation = "READ COMMITTED";
+        int _lockTimeout = -1;
+
+        /// <summary>SET LOCK_TIMEOUT (ms, -1 waits for ever) as PostgreSQL's lock_timeout on each connection.</summary>
+        public int LockTimeout
+        {
+            get => _lockTimeout;
+            set
+            {
+                _lockTimeout = value;
+                foreach (var c in _pg.Values) Execute(c, $"SET lock_timeout = {Math.Max(0, value)}", null);
+            }
+        }
         public bool XactAbort, NoCount, FmtOnly, BrowseInfo;
         /// <summary>The table and columns of the INSERT BULK whose rows the next bulk load message brings.</summary>
         public (string Table, List<string> Columns)? PendingBulk;
@@ -183,6 +195,7 @@ namespace SqlServerStandIn
                 Execute(c, "DELETE FROM tsql.session_context WHERE pid = pg_backend_pid()", null);
             }
             XactAbort = NoCount = FmtOnly = BrowseInfo = false;
+            _lockTimeout = -1; // DISCARD ALL reset lock_timeout
             Isolation = "READ COMMITTED";
             Database = _loginDatabase;
         }
@@ -234,6 +247,7 @@ namespace SqlServerStandIn
             c = Open(datname);
             Setup(c);
             Execute(c, "DELETE FROM tsql.session_context WHERE pid = pg_backend_pid()", null); // left by an earlier backend of this pid
+            if (_lockTimeout >= 0) Execute(c, $"SET lock_timeout = {_lockTimeout}", null);
             _pg[datname] = c;
             return c;
         }
