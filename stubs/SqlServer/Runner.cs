@@ -37,6 +37,7 @@ namespace SqlServerStandIn
             bool failed = false;
             try { RunText(text); }
             catch (Abort) { failed = true; }
+            catch (SqlError e) { Report(e); failed = true; } // the batch does not parse
             finally { DropTableVariables(); }
             _w.Done(0xFD, failed ? Tds.DoneError : Tds.DoneFinal, 0, 0);
         }
@@ -49,8 +50,7 @@ namespace SqlServerStandIn
             {
                 var e = errors[0];
                 Program.Log($"syntax: line {e.Line}: {e.Message}");
-                Report(new SqlError(102, $"Incorrect syntax near line {e.Line}: {e.Message}", 15) { Line = e.Line });
-                throw new Abort();
+                throw new SqlError(102, e.Message, 15) { Line = e.Line };
             }
             foreach (var batch in ((TSqlScript)fragment).Batches)
             {
@@ -96,7 +96,7 @@ namespace SqlServerStandIn
             _error = e.Number;
             if (_tryDepth > 0) throw e;
             Report(e);
-            bool statementOnly = e.Number is 2627 or 2601 or 547 or 515 or 8152 or 8134 or 3902 or 3903 or 1801 or 2714 or 3701 || e.Severity <= 10;
+            bool statementOnly = e.Number is 102 or 2627 or 2601 or 547 or 515 or 8152 or 8134 or 3902 or 3903 or 1801 or 2714 or 3701 || e.Severity <= 10;
             if (_s.XactAbort || !statementOnly) throw new Abort();
         }
 
@@ -132,9 +132,7 @@ namespace SqlServerStandIn
                     }
                     break;
                 case DeclareTableVariableStatement t:
-                    string tv = t.Body.VariableName.Value;
-                    _s.Run(null, $"DROP TABLE IF EXISTS pg_temp.\"{tv.ToLowerInvariant()}\"", null);
-                    _tableVars.Add(tv);
+                    _tableVars.Add(t.Body.VariableName.Value);
                     Generic(st);
                     break;
                 case SetVariableStatement sv: SetVariable(sv); break;
@@ -179,6 +177,7 @@ namespace SqlServerStandIn
                     if (ps.Options.HasFlag(SetOptions.NoCount)) _s.NoCount = ps.IsOn;
                     if (ps.Options.HasFlag(SetOptions.XactAbort)) _s.XactAbort = ps.IsOn;
                     if (ps.Options.HasFlag(SetOptions.FmtOnly)) _s.FmtOnly = ps.IsOn;
+                    if (ps.Options.HasFlag(SetOptions.NoBrowsetable)) _s.BrowseInfo = ps.IsOn;
                     break;
                 case SetTransactionIsolationLevelStatement iso:
                     _s.Isolation = iso.Level switch
@@ -188,9 +187,34 @@ namespace SqlServerStandIn
                     };
                     break;
                 case SetStatisticsStatement or SetRowCountStatement: break;
-                case SetCommandStatement or SetErrorLevelStatement or SetTextSizeStatement: break; // DATEFORMAT, LOCK_TIMEOUT, DEADLOCK_PRIORITY …
+                case SetCommandStatement sc:
+                    foreach (var lt in sc.Commands.OfType<GeneralSetCommand>().Where(g => g.CommandType == GeneralSetCommandType.LockTimeout))
+                        _s.LockTimeout = Convert.ToInt32(Eval(lt.Parameter));
+                    break; // DATEFORMAT, DEADLOCK_PRIORITY … as PostgreSQL has them
+                case SetErrorLevelStatement or SetTextSizeStatement: break;
                 case ProcedureStatementBody pb when st is CreateProcedureStatement or AlterProcedureStatement or CreateOrAlterProcedureStatement: SaveProcedure(pb); break;
                 case DropProcedureStatement dp: foreach (var o in dp.Objects) DropProcedure(o, dp.IsIfExists); break;
+                case DeclareCursorStatement dc: _cursors[dc.Name.Value] = (dc.CursorDefinition.Select, null, 0); break;
+                case OpenCursorStatement oc:
+                    {
+                        var (select, _, _) = Cursor(oc.Cursor);
+                        _cursors[oc.Cursor.Name.Identifier.Value] = (select, Run(PgGenerator.Statement(select, Context())).Rows, 0);
+                        break;
+                    }
+                case FetchCursorStatement fc:
+                    {
+                        var (select, rows, next) = Cursor(fc.Cursor);
+                        if (fc.FetchType != null && fc.FetchType.Orientation is not (FetchOrientation.Next or FetchOrientation.None))
+                            throw new UnsupportedSqlException(16911, "FETCH " + fc.FetchType.Orientation, "fetch: The fetch type can be used only with scrollable cursors.");
+                        if (rows == null) throw new SqlError(16917, "Cursor is not open.");
+                        _fetchStatus = next < rows.Count ? 0 : -1;
+                        if (_fetchStatus == 0)
+                            for (int i = 0; i < fc.IntoVariables.Count; i++) Assign(fc.IntoVariables[i].Name, rows[next][i]);
+                        _cursors[fc.Cursor.Name.Identifier.Value] = (select, rows, next + 1);
+                        break;
+                    }
+                case CloseCursorStatement cc: _cursors[cc.Cursor.Name.Identifier.Value] = (Cursor(cc.Cursor).Select, null, 0); break;
+                case DeallocateCursorStatement dac: Cursor(dac.Cursor); _cursors.Remove(dac.Cursor.Name.Identifier.Value); break;
                 case InsertBulkStatement ib:
                     _s.PendingBulk = (Name(ib.To), ib.ColumnDefinitions.Select(c => c.Column.ColumnIdentifier.Value).ToList());
                     break;
@@ -199,6 +223,14 @@ namespace SqlServerStandIn
                 default: Generic(st); break;
             }
         }
+
+        /// <summary>A cursor: its query, the rows OPEN read (null while closed) and the next row FETCH gives.</summary>
+        readonly Dictionary<string, (SelectStatement Select, List<object[]> Rows, int Next)> _cursors = new(StringComparer.OrdinalIgnoreCase);
+        int _fetchStatus = -1;
+
+        (SelectStatement Select, List<object[]> Rows, int Next) Cursor(CursorId id) =>
+            id.Name.Identifier != null && _cursors.TryGetValue(id.Name.Identifier.Value, out var c) ? c
+                : throw new SqlError(16916, $"A cursor with the name '{id.Name.Identifier?.Value}' does not exist.");
 
         void NoTransaction(string what)
         {
@@ -256,7 +288,7 @@ namespace SqlServerStandIn
                 "@@ROWCOUNT" => _rowCount,
                 "@@TRANCOUNT" => _s.TranCount,
                 "@@ERROR" => _error,
-                "@@FETCH_STATUS" => -1,
+                "@@FETCH_STATUS" => _fetchStatus,
                 "@@NESTLEVEL" => _nest,
                 "ERROR_MESSAGE()" => _caught?.Message,
                 "ERROR_NUMBER()" => _caught?.Number,

@@ -43,7 +43,19 @@ namespace SqlServerStandIn
         public string Database { get; private set; }
         public int TranCount { get; private set; }
         public string Isolation = "READ COMMITTED";
-        public bool XactAbort, NoCount, FmtOnly;
+        int _lockTimeout = -1;
+
+        /// <summary>SET LOCK_TIMEOUT (ms, -1 waits for ever) as PostgreSQL's lock_timeout on each connection.</summary>
+        public int LockTimeout
+        {
+            get => _lockTimeout;
+            set
+            {
+                _lockTimeout = value;
+                foreach (var c in _pg.Values) Execute(c, $"SET lock_timeout = {Math.Max(0, value)}", null);
+            }
+        }
+        public bool XactAbort, NoCount, FmtOnly, BrowseInfo;
         /// <summary>The table and columns of the INSERT BULK whose rows the next bulk load message brings.</summary>
         public (string Table, List<string> Columns)? PendingBulk;
         long _tranId;
@@ -64,7 +76,7 @@ namespace SqlServerStandIn
                     var w = Output = new TokenWriter();
                     try
                     {
-                        if ((status & 0x08) != 0) Reset();
+                        if ((status & 0x18) != 0) Reset(); // RESETCONNECTION (SKIPTRAN): a pooled connection taken again
                         Request(type, data, w);
                     }
                     catch (Exception e) when (e is not (IOException or InvalidDataException or SocketException))
@@ -177,8 +189,13 @@ namespace SqlServerStandIn
         void Reset()
         {
             if (TranCount > 0) EndTransaction(false);
-            foreach (var c in _pg.Values) Execute(c, "DISCARD ALL", null);
-            XactAbort = NoCount = FmtOnly = false;
+            foreach (var c in _pg.Values)
+            {
+                Execute(c, "DISCARD ALL", null);
+                Execute(c, "DELETE FROM tsql.session_context WHERE pid = pg_backend_pid()", null);
+            }
+            XactAbort = NoCount = FmtOnly = BrowseInfo = false;
+            _lockTimeout = -1; // DISCARD ALL reset lock_timeout
             Isolation = "READ COMMITTED";
             Database = _loginDatabase;
         }
@@ -188,10 +205,15 @@ namespace SqlServerStandIn
         /// <summary>The PostgreSQL database for a SQL Server database name (any case), or null.</summary>
         public string Resolve(string name)
         {
-            using var c = Open("master");
-            var rows = Execute(c, "SELECT datname FROM pg_database WHERE lower(datname) = lower($1) AND NOT datistemplate ORDER BY datname = $1 DESC", new object[] { name });
-            return rows.Rows.Count > 0 ? (string)rows.Rows[0][0] : null;
+            if (_resolved.TryGetValue(name, out var known)) return known;
+            const string sql = "SELECT datname FROM pg_database WHERE lower(datname) = lower($1) AND NOT datistemplate ORDER BY datname = $1 DESC";
+            PgResult rows;
+            if (_pg.TryGetValue("master", out var master)) rows = Execute(master, sql, new object[] { name });
+            else using (var c = Open("master")) rows = Execute(c, sql, new object[] { name });
+            return rows.Rows.Count > 0 ? _resolved[name] = (string)rows.Rows[0][0] : null;
         }
+        /// <summary>Names found before (three-part names look them up often); CREATE, DROP and USE look again.</summary>
+        readonly Dictionary<string, string> _resolved = new(StringComparer.OrdinalIgnoreCase);
 
         NpgsqlConnection Open(string datname)
         {
@@ -224,6 +246,8 @@ namespace SqlServerStandIn
             if (_pg.TryGetValue(datname, out var c)) return c;
             c = Open(datname);
             Setup(c);
+            Execute(c, "DELETE FROM tsql.session_context WHERE pid = pg_backend_pid()", null); // left by an earlier backend of this pid
+            if (_lockTimeout >= 0) Execute(c, $"SET lock_timeout = {_lockTimeout}", null);
             _pg[datname] = c;
             return c;
         }
@@ -247,6 +271,7 @@ namespace SqlServerStandIn
 
         public void UseDatabase(string name, TokenWriter w)
         {
+            _resolved.Remove(name);
             string db = Resolve(name) ?? throw new SqlError(911, $"Database '{name}' does not exist. Make sure that the name is entered correctly.");
             Connection(db);
             string old = Database;
@@ -258,6 +283,7 @@ namespace SqlServerStandIn
         /// <summary>A new database, set up for the generator's SQL (unless a restore brings its own).</summary>
         public void CreateDatabase(string name, bool setup = true)
         {
+            _resolved.Remove(name);
             if (Resolve(name) != null) throw new SqlError(1801, $"Database '{name}' already exists. Choose a different database name.");
             Execute(Connection("master"), $"CREATE DATABASE \"{name.Replace("\"", "\"\"")}\"", null);
             if (setup) Connection(name);
@@ -265,10 +291,12 @@ namespace SqlServerStandIn
 
         public void DropDatabase(string name)
         {
+            _resolved.Remove(name);
             string db = Resolve(name) ?? throw new SqlError(3701, $"Cannot drop the database '{name}', because it does not exist or you do not have permission.", 11);
             if (string.Equals(db, Database, StringComparison.OrdinalIgnoreCase))
                 throw new SqlError(3702, $"Cannot drop database \"{db}\" because it is currently in use.");
             if (_pg.Remove(db, out var c)) c.Dispose();
+            _resolved.Clear();
             Execute(Connection("master"), $"DROP DATABASE \"{db.Replace("\"", "\"\"")}\" WITH (FORCE)", null);
         }
 
@@ -283,7 +311,7 @@ namespace SqlServerStandIn
             if (guard) Execute(c, "SAVEPOINT standin_statement", null);
             try
             {
-                var r = Execute(c, sql, args, names);
+                var r = Execute(c, sql, args, names, BrowseInfo);
                 if (guard) Execute(c, "RELEASE SAVEPOINT standin_statement", null);
                 return r;
             }
@@ -299,13 +327,13 @@ namespace SqlServerStandIn
             }
         }
 
-        static PgResult Execute(NpgsqlConnection c, string sql, IList<object> args, IList<string> names = null)
+        static PgResult Execute(NpgsqlConnection c, string sql, IList<object> args, IList<string> names = null, bool browse = false)
         {
             using var cmd = new NpgsqlCommand(sql, c);
             if (args != null) foreach (var a in args) cmd.Parameters.Add(Parameter(a));
             try
             {
-                using var rd = cmd.ExecuteReader();
+                using var rd = cmd.ExecuteReader(browse ? System.Data.CommandBehavior.KeyInfo : System.Data.CommandBehavior.Default);
                 var result = new PgResult();
                 do
                 {
@@ -320,11 +348,18 @@ namespace SqlServerStandIn
                         result.Rows.Add(row);
                     }
                     for (int i = 0; i < rd.FieldCount; i++) Describe(result.Columns[i], rd.GetDataTypeName(i), rd.GetFieldType(i), result.Rows, i);
+                    if (browse)
+                        foreach (var (col, info) in result.Columns.Zip(rd.GetColumnSchema()))
+                            if (info.BaseTableName != null && info.BaseColumnName != null)
+                            {
+                                (col.BaseSchema, col.BaseTable, col.BaseColumn) = (info.BaseSchemaName, info.BaseTableName, info.BaseColumnName);
+                                (col.Key, col.Identity, col.Nullable) = (info.IsKey == true, info.IsIdentity == true || info.IsAutoIncrement == true, info.AllowDBNull != false);
+                            }
                 } while (rd.NextResult());
                 result.Affected = rd.RecordsAffected >= 0 ? rd.RecordsAffected : result.Rows.Count;
                 return result;
             }
-            catch (PostgresException e) { throw Errors.From(e); }
+            catch (PostgresException e) { throw Errors.From(e, sql); }
             catch (InvalidOperationException e) when (c.State != System.Data.ConnectionState.Open) { throw new SqlError(10054, "A transport-level error has occurred: " + e.Message, 20); }
         }
 
