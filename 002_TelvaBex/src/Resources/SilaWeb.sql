@@ -166,7 +166,7 @@ CREATE TABLE sila_web.DesktopCostReplay(
     SheetID bigint NOT NULL,
     DocumentID bigint NOT NULL,
     UserNo bigint NOT NULL,
-    CreatedUtc datetime2(0) NOT NULL CONSTRAINT DF_SilaWebDesktopCostReplay_Created DEFAULT SYSUTCDATETIME(),
+    NotedUtc datetime2(3) NOT NULL CONSTRAINT DF_SilaWebDesktopCostReplay_Noted DEFAULT SYSUTCDATETIME(),
     CONSTRAINT PK_SilaWebDesktopCostReplay PRIMARY KEY(SheetID,DocumentID));
 GO
 IF OBJECT_ID(N'sila_web.DocumentOrigin',N'U') IS NULL
