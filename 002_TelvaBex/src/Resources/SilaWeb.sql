@@ -233,7 +233,7 @@ CREATE TABLE sila_web.MessagingStatus(
     Id int NOT NULL CONSTRAINT PK_SilaWebMessagingStatus PRIMARY KEY,
     WhatsAppReady bit NOT NULL CONSTRAINT DF_SilaWebMessagingStatus_Ready DEFAULT 0,
     WhatsAppReason nvarchar(400) NULL,
-    UpdatedUtc datetime2(0) NULL);
+    CheckedUtc datetime2(0) NULL);
 GO
 IF NOT EXISTS(SELECT 1 FROM sila_web.MessagingStatus WHERE Id=1) INSERT sila_web.MessagingStatus(Id) VALUES(1);
 GO
@@ -265,6 +265,8 @@ CREATE TABLE sila_web.PrintJob(
     AccountID bigint NULL,
     FromDate date NULL,
     ToDate date NULL,
+    ReportKey varchar(60) NULL,
+    Event varchar(20) NULL,
     Params nvarchar(max) NULL,
     Json nvarchar(max) NULL,
     Pdf varbinary(max) NULL,
@@ -306,6 +308,8 @@ CREATE TABLE sila_web.ShareLink(
     AccountID bigint NULL,
     FromDate date NULL,
     ToDate date NULL,
+    ReportKey varchar(60) NULL,
+    Params nvarchar(max) NULL,
     Pdf varbinary(max) NULL,
     FileName nvarchar(200) NULL,
     PartyName nvarchar(300) NULL,
