@@ -68,8 +68,8 @@ IF COL_LENGTH(N'dbo.TblAccountTxnCategory', N'TreeID') IS NULL ALTER TABLE [dbo]
 
 --[TblAlamalyat]
 IF OBJECT_ID(N'dbo.TblAlamalyat', N'U') IS NULL CREATE TABLE [dbo].[TblAlamalyat] (
-    [Almadfo] nvarchar(250) NULL,
-    [Alqema] nvarchar(250) NULL,
+    [Almadfo] decimal(18,3) NULL DEFAULT 0,
+    [Alqema] decimal(18,3) NULL DEFAULT 0,
     [AmalyaNo] bigint NULL DEFAULT 0,
     [ComNo] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
@@ -91,8 +91,8 @@ IF OBJECT_ID(N'dbo.TblAlamalyat', N'U') IS NULL CREATE TABLE [dbo].[TblAlamalyat
     [ShiftID] bigint NULL DEFAULT 0,
     [SickNo] bigint NULL DEFAULT 0,
     [UserName] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblAlamalyat', N'Almadfo') IS NULL ALTER TABLE [dbo].[TblAlamalyat] ADD [Almadfo] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblAlamalyat', N'Alqema') IS NULL ALTER TABLE [dbo].[TblAlamalyat] ADD [Alqema] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblAlamalyat', N'Almadfo') IS NULL ALTER TABLE [dbo].[TblAlamalyat] ADD [Almadfo] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblAlamalyat', N'Alqema') IS NULL ALTER TABLE [dbo].[TblAlamalyat] ADD [Alqema] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblAlamalyat', N'AmalyaNo') IS NULL ALTER TABLE [dbo].[TblAlamalyat] ADD [AmalyaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblAlamalyat', N'ComNo') IS NULL ALTER TABLE [dbo].[TblAlamalyat] ADD [ComNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblAlamalyat', N'Del') IS NULL ALTER TABLE [dbo].[TblAlamalyat] ADD [Del] int NULL DEFAULT 0
@@ -172,7 +172,7 @@ IF OBJECT_ID(N'dbo.TblArchiveIndexJob', N'U') IS NULL CREATE TABLE [dbo].[TblArc
     [Error] nvarchar(250) NULL,
     [FileID] bigint NULL DEFAULT 0,
     [JobID] bigint NULL DEFAULT 0,
-    [LeaseUntil] nvarchar(250) NULL,
+    [LeaseUntil] datetime NULL,
     [NextPart] nvarchar(250) NULL,
     [OwnerToken] nvarchar(250) NULL,
     [Priority] bigint NULL DEFAULT 0,
@@ -187,7 +187,7 @@ IF COL_LENGTH(N'dbo.TblArchiveIndexJob', N'EngineVersion') IS NULL ALTER TABLE [
 IF COL_LENGTH(N'dbo.TblArchiveIndexJob', N'Error') IS NULL ALTER TABLE [dbo].[TblArchiveIndexJob] ADD [Error] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblArchiveIndexJob', N'FileID') IS NULL ALTER TABLE [dbo].[TblArchiveIndexJob] ADD [FileID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblArchiveIndexJob', N'JobID') IS NULL ALTER TABLE [dbo].[TblArchiveIndexJob] ADD [JobID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblArchiveIndexJob', N'LeaseUntil') IS NULL ALTER TABLE [dbo].[TblArchiveIndexJob] ADD [LeaseUntil] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblArchiveIndexJob', N'LeaseUntil') IS NULL ALTER TABLE [dbo].[TblArchiveIndexJob] ADD [LeaseUntil] datetime NULL
 IF COL_LENGTH(N'dbo.TblArchiveIndexJob', N'NextPart') IS NULL ALTER TABLE [dbo].[TblArchiveIndexJob] ADD [NextPart] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblArchiveIndexJob', N'OwnerToken') IS NULL ALTER TABLE [dbo].[TblArchiveIndexJob] ADD [OwnerToken] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblArchiveIndexJob', N'Priority') IS NULL ALTER TABLE [dbo].[TblArchiveIndexJob] ADD [Priority] bigint NULL DEFAULT 0
@@ -219,19 +219,19 @@ IF COL_LENGTH(N'dbo.TblArchiveSearchPart', N'SearchText') IS NULL ALTER TABLE [d
 --[TblBarcode]
 IF OBJECT_ID(N'dbo.TblBarcode', N'U') IS NULL CREATE TABLE [dbo].[TblBarcode] (
     [BarcodeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Alard] nvarchar(250) NULL,
-    [Alertefa] nvarchar(250) NULL,
+    [Alard] decimal(18,3) NULL DEFAULT 0,
+    [Alertefa] decimal(18,3) NULL DEFAULT 0,
     [Alhozma] nvarchar(250) NULL,
-    [Altol] nvarchar(250) NULL,
+    [Altol] decimal(18,3) NULL DEFAULT 0,
     [BarcodeSale] bit NULL DEFAULT 0,
     [BarcodeUnitID] bit NULL DEFAULT 0,
     [ItemBarcode] nvarchar(250) NULL,
     [ItemID] bigint NULL DEFAULT 0,
     [SubPackCode] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblBarcode', N'Alard') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Alard] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblBarcode', N'Alertefa') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Alertefa] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblBarcode', N'Alard') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Alard] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblBarcode', N'Alertefa') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Alertefa] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBarcode', N'Alhozma') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Alhozma] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblBarcode', N'Altol') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Altol] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblBarcode', N'Altol') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Altol] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBarcode', N'BarcodeSale') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [BarcodeSale] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBarcode', N'BarcodeUnitID') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [BarcodeUnitID] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBarcode', N'ItemBarcode') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [ItemBarcode] nvarchar(250) NULL
@@ -241,8 +241,16 @@ IF COL_LENGTH(N'dbo.TblBarcode', N'SubPackCode') IS NULL ALTER TABLE [dbo].[TblB
 --[TblBarcodeCreator]
 IF OBJECT_ID(N'dbo.TblBarcodeCreator', N'U') IS NULL CREATE TABLE [dbo].[TblBarcodeCreator] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Barcode] bit NULL DEFAULT 0)
+    [Barcode] bit NULL DEFAULT 0,
+    [ChHideSar] bit NULL DEFAULT 0,
+    [Text1] nvarchar(max) NULL,
+    [Text2] nvarchar(max) NULL,
+    [Titel] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'Barcode') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [Barcode] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'ChHideSar') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [ChHideSar] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'Text1') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [Text1] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'Text2') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [Text2] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'Titel') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [Titel] nvarchar(250) NULL
 
 --[TblBranch]
 IF OBJECT_ID(N'dbo.TblBranch', N'U') IS NULL CREATE TABLE [dbo].[TblBranch] (
@@ -251,7 +259,7 @@ IF OBJECT_ID(N'dbo.TblBranch', N'U') IS NULL CREATE TABLE [dbo].[TblBranch] (
     [BranchDetails] nvarchar(max) NULL,
     [BranchLogoPath] nvarchar(250) NULL,
     [BranchName] nvarchar(250) NULL,
-    [BranchNo] bigint NULL DEFAULT 0,
+    [BranchNo] nvarchar(250) NULL,
     [BranchPhone] nvarchar(250) NULL,
     [DefaultKhazenaTreeID] bigint NULL DEFAULT 0,
     [DefaultStoreID] bigint NULL DEFAULT 0,
@@ -273,7 +281,7 @@ IF COL_LENGTH(N'dbo.TblBranch', N'BranchAddress') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblBranch', N'BranchDetails') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [BranchDetails] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblBranch', N'BranchLogoPath') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [BranchLogoPath] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBranch', N'BranchName') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [BranchName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblBranch', N'BranchNo') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [BranchNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblBranch', N'BranchNo') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [BranchNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBranch', N'BranchPhone') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [BranchPhone] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBranch', N'DefaultKhazenaTreeID') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [DefaultKhazenaTreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBranch', N'DefaultStoreID') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [DefaultStoreID] bigint NULL DEFAULT 0
@@ -775,7 +783,7 @@ IF OBJECT_ID(N'dbo.TblCustomerGroup', N'U') IS NULL CREATE TABLE [dbo].[TblCusto
     [CustomerGroupID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [CustomerEstehqaqDay] bigint NULL DEFAULT 0,
     [CustomerGroupName] nvarchar(250) NULL,
-    [CustomerMaxMelsavel] nvarchar(250) NULL,
+    [CustomerMaxMelsavel] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
@@ -785,7 +793,7 @@ IF OBJECT_ID(N'dbo.TblCustomerGroup', N'U') IS NULL CREATE TABLE [dbo].[TblCusto
     [FatoraSarType] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblCustomerGroup', N'CustomerEstehqaqDay') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [CustomerEstehqaqDay] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCustomerGroup', N'CustomerGroupName') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [CustomerGroupName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCustomerGroup', N'CustomerMaxMelsavel') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [CustomerMaxMelsavel] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblCustomerGroup', N'CustomerMaxMelsavel') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [CustomerMaxMelsavel] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCustomerGroup', N'Del') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCustomerGroup', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblCustomerGroup', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [DeleteUser] bigint NULL DEFAULT 0
@@ -895,7 +903,7 @@ IF OBJECT_ID(N'dbo.TblDoctorEncounter', N'U') IS NULL CREATE TABLE [dbo].[TblDoc
     [SickNo] bigint NULL DEFAULT 0,
     [SignedDate] datetime NULL,
     [SignedTime] datetime NULL,
-    [SignedUser] nvarchar(250) NULL,
+    [SignedUser] decimal(18,3) NULL DEFAULT 0,
     [Status] nvarchar(250) NULL,
     [SubjectiveSummary] nvarchar(250) NULL,
     [VersionNo] nvarchar(250) NULL)
@@ -932,7 +940,7 @@ IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SaveUser') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SickNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [SickNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SignedDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [SignedDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SignedTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [SignedTime] datetime NULL
-IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SignedUser') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [SignedUser] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SignedUser') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [SignedUser] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'Status') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [Status] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SubjectiveSummary') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [SubjectiveSummary] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'VersionNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [VersionNo] nvarchar(250) NULL
@@ -1033,8 +1041,8 @@ IF COL_LENGTH(N'dbo.TblDocumentClassificationShareOrigin', N'Secret') IS NULL AL
 --[TblDocumentClassificationSnapshotState]
 IF OBJECT_ID(N'dbo.TblDocumentClassificationSnapshotState', N'U') IS NULL CREATE TABLE [dbo].[TblDocumentClassificationSnapshotState] (
     [Id] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Generation] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSnapshotState', N'Generation') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSnapshotState] ADD [Generation] nvarchar(250) NULL
+    [Generation] decimal(18,3) NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblDocumentClassificationSnapshotState', N'Generation') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSnapshotState] ADD [Generation] decimal(18,3) NULL DEFAULT 0
 
 --[TblDocumentLink]
 IF OBJECT_ID(N'dbo.TblDocumentLink', N'U') IS NULL CREATE TABLE [dbo].[TblDocumentLink] (
@@ -1149,8 +1157,8 @@ IF OBJECT_ID(N'dbo.TblEsal', N'U') IS NULL CREATE TABLE [dbo].[TblEsal] (
     [BranchID] bigint NULL DEFAULT 0,
     [CurrCost_da] decimal(18,3) NULL DEFAULT 0,
     [CurrCost_ma] decimal(18,3) NULL DEFAULT 0,
-    [CurrEsalAlkhasm] nvarchar(250) NULL,
-    [CurrEsalAlQema] nvarchar(250) NULL,
+    [CurrEsalAlkhasm] decimal(18,3) NULL DEFAULT 0,
+    [CurrEsalAlQema] decimal(18,3) NULL DEFAULT 0,
     [CurrEsalAlQema_da] nvarchar(250) NULL,
     [CurrEsalAlQema_ma] nvarchar(250) NULL,
     [CurrID] bigint NULL DEFAULT 0,
@@ -1171,10 +1179,10 @@ IF OBJECT_ID(N'dbo.TblEsal', N'U') IS NULL CREATE TABLE [dbo].[TblEsal] (
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
-    [EsalAlkhasm] nvarchar(250) NULL,
-    [EsalAlQema] nvarchar(250) NULL,
+    [EsalAlkhasm] decimal(18,3) NULL DEFAULT 0,
+    [EsalAlQema] decimal(18,3) NULL DEFAULT 0,
     [EsalAlQema_da] nvarchar(250) NULL,
-    [EsalAlQema_ma] nvarchar(250) NULL,
+    [EsalAlQema_ma] decimal(18,3) NULL DEFAULT 0,
     [EsalID] bigint NULL DEFAULT 0,
     [EsalNote] nvarchar(max) NULL,
     [EsalPrinted] nvarchar(250) NULL,
@@ -1214,8 +1222,8 @@ IF OBJECT_ID(N'dbo.TblEsal', N'U') IS NULL CREATE TABLE [dbo].[TblEsal] (
 IF COL_LENGTH(N'dbo.TblEsal', N'BranchID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrCost_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrCost_da] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrCost_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrCost_ma] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlkhasm') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlkhasm] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlkhasm') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlkhasm] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema_da] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema_ma] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrID] bigint NULL DEFAULT 0
@@ -1236,10 +1244,10 @@ IF COL_LENGTH(N'dbo.TblEsal', N'DocumentWait') IS NULL ALTER TABLE [dbo].[TblEsa
 IF COL_LENGTH(N'dbo.TblEsal', N'EditDate') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblEsal', N'EditTime') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblEsal', N'EditUser') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EditUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlkhasm') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlkhasm] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlkhasm') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlkhasm] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema_da] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema_ma] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema_ma] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalNote') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalPrinted') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalPrinted] nvarchar(250) NULL
@@ -1292,7 +1300,7 @@ IF COL_LENGTH(N'dbo.TblEsalAndFatora', N'FatoraID') IS NULL ALTER TABLE [dbo].[T
 --[TblEwa]
 IF OBJECT_ID(N'dbo.TblEwa', N'U') IS NULL CREATE TABLE [dbo].[TblEwa] (
     [AlqesmName] nvarchar(250) NULL,
-    [BedNo] bigint NULL DEFAULT 0,
+    [BedNo] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
@@ -1307,20 +1315,20 @@ IF OBJECT_ID(N'dbo.TblEwa', N'U') IS NULL CREATE TABLE [dbo].[TblEwa] (
     [EnterTime] datetime NULL,
     [ExitDate] datetime NULL,
     [ExitTime] datetime NULL,
-    [FileExit] nvarchar(250) NULL,
+    [FileExit] decimal(18,3) NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [RoomChargeUnit] nvarchar(250) NULL,
     [RoomInvoiceDays] bigint NULL DEFAULT 0,
     [RoomInvoiceDocumentType] bigint NULL DEFAULT 0,
     [RoomInvoiceID] bigint NULL DEFAULT 0,
-    [RoomNo] bigint NULL DEFAULT 0,
+    [RoomNo] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [SickNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblEwa', N'AlqesmName') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [AlqesmName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblEwa', N'BedNo') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [BedNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEwa', N'BedNo') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [BedNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblEwa', N'Del') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEwa', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblEwa', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [DeleteUser] bigint NULL DEFAULT 0
@@ -1335,14 +1343,14 @@ IF COL_LENGTH(N'dbo.TblEwa', N'EnterNo') IS NULL ALTER TABLE [dbo].[TblEwa] ADD 
 IF COL_LENGTH(N'dbo.TblEwa', N'EnterTime') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [EnterTime] datetime NULL
 IF COL_LENGTH(N'dbo.TblEwa', N'ExitDate') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [ExitDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblEwa', N'ExitTime') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [ExitTime] datetime NULL
-IF COL_LENGTH(N'dbo.TblEwa', N'FileExit') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [FileExit] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblEwa', N'FileExit') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [FileExit] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEwa', N'ItemID') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEwa', N'Note') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblEwa', N'RoomChargeUnit') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomChargeUnit] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblEwa', N'RoomInvoiceDays') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomInvoiceDays] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEwa', N'RoomInvoiceDocumentType') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomInvoiceDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEwa', N'RoomInvoiceID') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomInvoiceID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblEwa', N'RoomNo') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEwa', N'RoomNo') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblEwa', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblEwa', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblEwa', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -1356,11 +1364,11 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [CheckInDate] bit NULL DEFAULT 0,
     [CheckOutDate] bit NULL DEFAULT 0,
     [CompanyID] bigint NULL DEFAULT 0,
-    [CurrFatoraAlbaqy] nvarchar(250) NULL,
-    [CurrFatoraAlkhasm] nvarchar(250) NULL,
-    [CurrFatoraAlmadfo] nvarchar(250) NULL,
-    [CurrFatoraAlmadfoCard] nvarchar(250) NULL,
-    [CurrFatoraAlsafy] nvarchar(250) NULL,
+    [CurrFatoraAlbaqy] decimal(18,3) NULL DEFAULT 0,
+    [CurrFatoraAlkhasm] decimal(18,3) NULL DEFAULT 0,
+    [CurrFatoraAlmadfo] decimal(18,3) NULL DEFAULT 0,
+    [CurrFatoraAlmadfoCard] decimal(18,3) NULL DEFAULT 0,
+    [CurrFatoraAlsafy] decimal(18,3) NULL DEFAULT 0,
     [CurrFatoraTotal] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
@@ -1370,8 +1378,8 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [DeleteUser] bigint NULL DEFAULT 0,
     [DocumentClassification] tinyint NULL DEFAULT 0,
     [DocumentDate] datetime NULL,
-    [DocumentDateSadad] nvarchar(250) NULL,
-    [DocumentDateTaslem] nvarchar(250) NULL,
+    [DocumentDateSadad] datetime NULL,
+    [DocumentDateTaslem] datetime NULL,
     [DocumentID] bigint NULL DEFAULT 0,
     [DocumentNo] nvarchar(200) NULL,
     [DocumentType] bigint NULL DEFAULT 0,
@@ -1384,14 +1392,14 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [EstelamType] bigint NULL DEFAULT 0,
     [ExpectedDate] datetime NULL,
     [ExpenseAllocationMode] bigint NULL DEFAULT 0,
-    [FatoraAlbaqy] nvarchar(250) NULL,
-    [FatoraAlkhasm] nvarchar(250) NULL,
-    [FatoraAlmadfo] nvarchar(250) NULL,
-    [FatoraAlmadfoCard] nvarchar(250) NULL,
-    [FatoraAlsafy] nvarchar(250) NULL,
-    [FatoraBusy] nvarchar(250) NULL,
+    [FatoraAlbaqy] decimal(18,3) NULL DEFAULT 0,
+    [FatoraAlkhasm] decimal(18,3) NULL DEFAULT 0,
+    [FatoraAlmadfo] decimal(18,3) NULL DEFAULT 0,
+    [FatoraAlmadfoCard] decimal(18,3) NULL DEFAULT 0,
+    [FatoraAlsafy] decimal(18,3) NULL DEFAULT 0,
+    [FatoraBusy] decimal(18,3) NULL DEFAULT 0,
     [FatoraBusyHost] nvarchar(250) NULL,
-    [FatoraBusyUntil] nvarchar(250) NULL,
+    [FatoraBusyUntil] datetime NULL,
     [FatoraBusyUser] nvarchar(250) NULL,
     [FatoraDetailsNote] nvarchar(max) NULL,
     [FatoraDocumentType] bigint NULL DEFAULT 0,
@@ -1401,7 +1409,7 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [FatoraID] bigint NULL DEFAULT 0,
     [FatoraNote] nvarchar(max) NULL,
     [FatoraPayShraID] bigint NULL DEFAULT 0,
-    [FatoraPrinted] nvarchar(250) NULL,
+    [FatoraPrinted] decimal(18,3) NULL DEFAULT 0,
     [FatoraTotal] decimal(18,3) NULL DEFAULT 0,
     [FatoraType] bigint NULL DEFAULT 0,
     [FinancialTxnID] bigint NULL DEFAULT 0,
@@ -1414,7 +1422,7 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [HajezID] bigint NULL DEFAULT 0,
     [HasMarbleDetails] bit NULL DEFAULT 0,
     [KeyId] bigint NULL DEFAULT 0,
-    [ManufacturingBatchVersion] nvarchar(250) NULL,
+    [ManufacturingBatchVersion] decimal(18,3) NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [OfflineRef] nvarchar(250) NULL,
     [OrderClosedBy] nvarchar(250) NULL,
@@ -1426,7 +1434,7 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [RealCheckOutDate] datetime NULL,
     [RolloverID] bigint NULL DEFAULT 0,
     [RoomID] bigint NULL DEFAULT 0,
-    [RoomStatus] nvarchar(250) NULL,
+    [RoomStatus] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -1449,11 +1457,11 @@ IF COL_LENGTH(N'dbo.TblFatora', N'BranchID') IS NULL ALTER TABLE [dbo].[TblFator
 IF COL_LENGTH(N'dbo.TblFatora', N'CheckInDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CheckInDate] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'CheckOutDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CheckOutDate] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'CompanyID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CompanyID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlbaqy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlbaqy] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlkhasm') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlkhasm] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlmadfo') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlmadfo] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlmadfoCard') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlmadfoCard] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlsafy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlsafy] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlbaqy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlbaqy] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlkhasm') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlkhasm] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlmadfo') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlmadfo] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlmadfoCard') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlmadfoCard] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlsafy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlsafy] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraTotal') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraTotal] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'CurrID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'CurrSarf') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrSarf] decimal(18,3) NULL DEFAULT 0
@@ -1463,8 +1471,8 @@ IF COL_LENGTH(N'dbo.TblFatora', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblFat
 IF COL_LENGTH(N'dbo.TblFatora', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DeleteUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentClassification] tinyint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'DocumentDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'DocumentDateSadad') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentDateSadad] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'DocumentDateTaslem') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentDateTaslem] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'DocumentDateSadad') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentDateSadad] datetime NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'DocumentDateTaslem') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentDateTaslem] datetime NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'DocumentID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'DocumentNo') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentNo] nvarchar(200) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentType] bigint NULL DEFAULT 0
@@ -1477,14 +1485,14 @@ IF COL_LENGTH(N'dbo.TblFatora', N'EstehqaqDate') IS NULL ALTER TABLE [dbo].[TblF
 IF COL_LENGTH(N'dbo.TblFatora', N'EstelamType') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [EstelamType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ExpectedDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ExpectedDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'ExpenseAllocationMode') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ExpenseAllocationMode] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlbaqy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlbaqy] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlkhasm') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlkhasm] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlmadfo') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlmadfo] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlmadfoCard') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlmadfoCard] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlsafy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlsafy] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusy] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlbaqy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlbaqy] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlkhasm') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlkhasm] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlmadfo') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlmadfo] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlmadfoCard') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlmadfoCard] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlsafy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlsafy] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusy] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusyHost') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusyHost] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusyUntil') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusyUntil] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusyUntil') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusyUntil] datetime NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusyUser') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusyUser] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraDetailsNote') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraDetailsNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraDocumentType') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraDocumentType] bigint NULL DEFAULT 0
@@ -1494,7 +1502,7 @@ IF COL_LENGTH(N'dbo.TblFatora', N'FatoraGridNote') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraNote') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraPayShraID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraPayShraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraPrinted') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraPrinted] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraPrinted') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraPrinted] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraTotal') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraTotal] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraType') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FinancialTxnID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FinancialTxnID] bigint NULL DEFAULT 0
@@ -1507,7 +1515,7 @@ IF COL_LENGTH(N'dbo.TblFatora', N'HajezDocumentType') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblFatora', N'HajezID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [HajezID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'HasMarbleDetails') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [HasMarbleDetails] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'KeyId') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [KeyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'ManufacturingBatchVersion') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ManufacturingBatchVersion] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'ManufacturingBatchVersion') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ManufacturingBatchVersion] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'Note') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'OfflineRef') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [OfflineRef] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'OrderClosedBy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [OrderClosedBy] nvarchar(250) NULL
@@ -1519,7 +1527,7 @@ IF COL_LENGTH(N'dbo.TblFatora', N'QaidID') IS NULL ALTER TABLE [dbo].[TblFatora]
 IF COL_LENGTH(N'dbo.TblFatora', N'RealCheckOutDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [RealCheckOutDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'RolloverID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [RolloverID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'RoomID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [RoomID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'RoomStatus') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [RoomStatus] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'RoomStatus') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [RoomStatus] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [SaveTime] time NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -1594,13 +1602,13 @@ IF COL_LENGTH(N'dbo.TblFatoraExpense', N'TreeID') IS NULL ALTER TABLE [dbo].[Tbl
 --[TblFatoraHaraka]
 IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatoraHaraka] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Aladad] nvarchar(250) NULL,
-    [Alard] nvarchar(250) NULL,
-    [Alertefa] nvarchar(250) NULL,
+    [Aladad] decimal(18,3) NULL DEFAULT 0,
+    [Alard] decimal(18,3) NULL DEFAULT 0,
+    [Alertefa] decimal(18,3) NULL DEFAULT 0,
     [Alhozma] nvarchar(250) NULL,
-    [Almadfo] nvarchar(250) NULL,
-    [AltahmelQema] nvarchar(250) NULL,
-    [Altol] nvarchar(250) NULL,
+    [Almadfo] decimal(18,3) NULL DEFAULT 0,
+    [AltahmelQema] decimal(18,3) NULL DEFAULT 0,
+    [Altol] decimal(18,3) NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CarIDNo] nvarchar(250) NULL,
     [CostAllocationPercent] decimal(18,3) NULL DEFAULT 0,
@@ -1609,13 +1617,13 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [CurrSar] decimal(18,3) NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
     [CysarexBarcode] nvarchar(250) NULL,
-    [CysarexBarcodeID] nvarchar(250) NULL,
+    [CysarexBarcodeID] decimal(18,3) NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
     [EiadaNo] bigint NULL DEFAULT 0,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
     [ExpectedDate] datetime NULL,
-    [ExpenseAllocated] nvarchar(250) NULL,
+    [ExpenseAllocated] decimal(18,3) NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [FatoraKmia] decimal(18,3) NULL DEFAULT 0,
     [GarmetraAmalID] bigint NULL DEFAULT 0,
@@ -1632,21 +1640,21 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [ItemName] nvarchar(max) NULL,
     [JardCalcVersion] bigint NULL DEFAULT 0,
     [KhedmaDate] datetime NULL,
-    [Kmia] nvarchar(250) NULL,
+    [Kmia] decimal(18,3) NULL DEFAULT 0,
     [KmiaJard] decimal(18,3) NULL DEFAULT 0,
-    [KmiaPay] bigint NULL DEFAULT 0,
-    [KmiaShra] nvarchar(250) NULL,
+    [KmiaPay] decimal(18,3) NULL DEFAULT 0,
+    [KmiaShra] decimal(18,3) NULL DEFAULT 0,
     [LabMahlolNo] bigint NULL DEFAULT 0,
     [LabResult] nvarchar(250) NULL,
     [LineIndex] bigint NULL DEFAULT 0,
     [ManualExpenseAllocation] nvarchar(250) NULL,
     [MarbleGroupID] bigint NULL DEFAULT 0,
     [MarbleUnitName] nvarchar(250) NULL,
-    [MaxUnitKmia] nvarchar(250) NULL,
+    [MaxUnitKmia] decimal(18,3) NULL DEFAULT 0,
     [MedicalServiceID] uniqueidentifier NULL,
-    [MontajItemNisba] decimal(18,3) NULL DEFAULT 0,
+    [MontajItemNisba] nvarchar(250) NULL,
     [Note] nvarchar(max) NULL,
-    [Printed] nvarchar(250) NULL,
+    [Printed] int NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
     [ProjectItemID] bigint NULL DEFAULT 0,
     [RecNote] nvarchar(max) NULL,
@@ -1656,7 +1664,7 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [StoreID] bigint NULL DEFAULT 0,
     [StoreName] nvarchar(max) NULL,
     [Sum] decimal(18,3) NULL DEFAULT 0,
-    [SumAlmadfo] nvarchar(250) NULL,
+    [SumAlmadfo] decimal(18,3) NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
     [UnitID] bigint NULL DEFAULT 0,
     [UnitKmia] decimal(18,3) NULL DEFAULT 0,
@@ -1664,13 +1672,13 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [WasteOfIDNumber] bigint NULL DEFAULT 0,
     [WastePercent] decimal(18,3) NULL DEFAULT 0,
     [WorkspaceMovement] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Aladad') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Aladad] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Alard') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Alard] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Alertefa') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Alertefa] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Aladad') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Aladad] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Alard') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Alard] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Alertefa') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Alertefa] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Alhozma') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Alhozma] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Almadfo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Almadfo] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'AltahmelQema') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [AltahmelQema] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Altol') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Altol] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Almadfo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Almadfo] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'AltahmelQema') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [AltahmelQema] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Altol') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Altol] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'BranchID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CarIDNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CarIDNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CostAllocationPercent') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CostAllocationPercent] decimal(18,3) NULL DEFAULT 0
@@ -1679,13 +1687,13 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CurrID') IS NULL ALTER TABLE [dbo].[TblF
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CurrSar') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CurrSar] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CurrSarf') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CurrSarf] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CysarexBarcode') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CysarexBarcode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CysarexBarcodeID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CysarexBarcodeID] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CysarexBarcodeID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CysarexBarcodeID] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'DocNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [DocNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [EiadaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'EiadaTypeNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [EiadaTypeNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ExpectedDate') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ExpectedDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ExpenseAllocated') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ExpenseAllocated] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ExpenseAllocated') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ExpenseAllocated] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'FatoraKmia') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [FatoraKmia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'GarmetraAmalID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [GarmetraAmalID] bigint NULL DEFAULT 0
@@ -1702,21 +1710,21 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ItemID') IS NULL ALTER TABLE [dbo].[TblF
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ItemName') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ItemName] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'JardCalcVersion') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [JardCalcVersion] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'KhedmaDate') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [KhedmaDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Kmia') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Kmia] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Kmia') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Kmia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'KmiaJard') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [KmiaJard] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'KmiaPay') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [KmiaPay] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'KmiaShra') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [KmiaShra] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'KmiaPay') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [KmiaPay] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'KmiaShra') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [KmiaShra] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'LabMahlolNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [LabMahlolNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'LabResult') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [LabResult] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'LineIndex') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [LineIndex] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ManualExpenseAllocation') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ManualExpenseAllocation] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'MarbleGroupID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [MarbleGroupID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'MarbleUnitName') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [MarbleUnitName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'MaxUnitKmia') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [MaxUnitKmia] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'MaxUnitKmia') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [MaxUnitKmia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'MedicalServiceID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [MedicalServiceID] uniqueidentifier NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'MontajItemNisba') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [MontajItemNisba] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'MontajItemNisba') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [MontajItemNisba] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Note') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Note] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Printed') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Printed] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Printed') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Printed] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ProjectID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ProjectID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ProjectItemID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ProjectItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'RecNote') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [RecNote] nvarchar(max) NULL
@@ -1726,7 +1734,7 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'SlahiaDate') IS NULL ALTER TABLE [dbo].[
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'StoreID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [StoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'StoreName') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [StoreName] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Sum') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Sum] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'SumAlmadfo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [SumAlmadfo] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'SumAlmadfo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [SumAlmadfo] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'TreeCostID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [TreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'UnitID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [UnitID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'UnitKmia') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [UnitKmia] decimal(18,3) NULL DEFAULT 0
@@ -1859,7 +1867,7 @@ IF OBJECT_ID(N'dbo.TblGarmetraAmal', N'U') IS NULL CREATE TABLE [dbo].[TblGarmet
     [FatoraType] bigint NULL DEFAULT 0,
     [GarmetraAmalCost] decimal(18,3) NULL DEFAULT 0,
     [GarmetraAmalDateClose] nvarchar(250) NULL,
-    [GarmetraAmalDateFinish] nvarchar(250) NULL,
+    [GarmetraAmalDateFinish] datetime NULL,
     [GarmetraAmalID] bigint NULL DEFAULT 0,
     [GarmetraAmalName] nvarchar(250) NULL,
     [GarmetraAmalState] bigint NULL DEFAULT 0,
@@ -1890,7 +1898,7 @@ IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'FatoraID') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'FatoraType') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [FatoraType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'GarmetraAmalCost') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [GarmetraAmalCost] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'GarmetraAmalDateClose') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [GarmetraAmalDateClose] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'GarmetraAmalDateFinish') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [GarmetraAmalDateFinish] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'GarmetraAmalDateFinish') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [GarmetraAmalDateFinish] datetime NULL
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'GarmetraAmalID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [GarmetraAmalID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'GarmetraAmalName') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [GarmetraAmalName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'GarmetraAmalState') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [GarmetraAmalState] bigint NULL DEFAULT 0
@@ -1912,11 +1920,11 @@ IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'UnitID') IS NULL ALTER TABLE [dbo].[TblG
 IF OBJECT_ID(N'dbo.TblGarmetraAmalAndTree', N'U') IS NULL CREATE TABLE [dbo].[TblGarmetraAmalAndTree] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AmalNote] nvarchar(max) NULL,
-    [AmalQema] nvarchar(250) NULL,
+    [AmalQema] decimal(18,3) NULL DEFAULT 0,
     [AmalTreeID] bigint NULL DEFAULT 0,
     [GarmetraAmalID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblGarmetraAmalAndTree', N'AmalNote') IS NULL ALTER TABLE [dbo].[TblGarmetraAmalAndTree] ADD [AmalNote] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblGarmetraAmalAndTree', N'AmalQema') IS NULL ALTER TABLE [dbo].[TblGarmetraAmalAndTree] ADD [AmalQema] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblGarmetraAmalAndTree', N'AmalQema') IS NULL ALTER TABLE [dbo].[TblGarmetraAmalAndTree] ADD [AmalQema] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmalAndTree', N'AmalTreeID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmalAndTree] ADD [AmalTreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmalAndTree', N'GarmetraAmalID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmalAndTree] ADD [GarmetraAmalID] bigint NULL DEFAULT 0
 
@@ -1924,10 +1932,10 @@ IF COL_LENGTH(N'dbo.TblGarmetraAmalAndTree', N'GarmetraAmalID') IS NULL ALTER TA
 IF OBJECT_ID(N'dbo.TblGeneralArchiveAcl', N'U') IS NULL CREATE TABLE [dbo].[TblGeneralArchiveAcl] (
     [FolderID] bigint NULL DEFAULT 0,
     [GroupNo] bigint NULL DEFAULT 0,
-    [Rights] bigint NULL DEFAULT 0)
+    [Rights] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblGeneralArchiveAcl', N'FolderID') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveAcl] ADD [FolderID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGeneralArchiveAcl', N'GroupNo') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveAcl] ADD [GroupNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblGeneralArchiveAcl', N'Rights') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveAcl] ADD [Rights] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblGeneralArchiveAcl', N'Rights') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveAcl] ADD [Rights] decimal(18,3) NULL DEFAULT 0
 
 --[TblGeneralArchiveFile]
 IF OBJECT_ID(N'dbo.TblGeneralArchiveFile', N'U') IS NULL CREATE TABLE [dbo].[TblGeneralArchiveFile] (
@@ -2022,15 +2030,23 @@ IF COL_LENGTH(N'dbo.TblHospitalTemplateState', N'TemplateVersion') IS NULL ALTER
 IF OBJECT_ID(N'dbo.TblInfo', N'U') IS NULL CREATE TABLE [dbo].[TblInfo] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Adress] nvarchar(max) NULL,
+    [Adress_2] nvarchar(max) NULL,
     [ClientName] nvarchar(250) NULL,
     [ImagePath] nvarchar(250) NULL,
+    [Note] nvarchar(max) NULL,
     [SubTitel] nvarchar(250) NULL,
-    [Titel] nvarchar(250) NULL)
+    [SubTitel_2] nvarchar(250) NULL,
+    [Titel] nvarchar(250) NULL,
+    [Titel_2] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblInfo', N'Adress') IS NULL ALTER TABLE [dbo].[TblInfo] ADD [Adress] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblInfo', N'Adress_2') IS NULL ALTER TABLE [dbo].[TblInfo] ADD [Adress_2] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblInfo', N'ClientName') IS NULL ALTER TABLE [dbo].[TblInfo] ADD [ClientName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblInfo', N'ImagePath') IS NULL ALTER TABLE [dbo].[TblInfo] ADD [ImagePath] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblInfo', N'Note') IS NULL ALTER TABLE [dbo].[TblInfo] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblInfo', N'SubTitel') IS NULL ALTER TABLE [dbo].[TblInfo] ADD [SubTitel] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblInfo', N'SubTitel_2') IS NULL ALTER TABLE [dbo].[TblInfo] ADD [SubTitel_2] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblInfo', N'Titel') IS NULL ALTER TABLE [dbo].[TblInfo] ADD [Titel] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblInfo', N'Titel_2') IS NULL ALTER TABLE [dbo].[TblInfo] ADD [Titel_2] nvarchar(250) NULL
 
 --[TblInventoryEffectiveMovementLink]
 IF OBJECT_ID(N'dbo.TblInventoryEffectiveMovementLink', N'U') IS NULL CREATE TABLE [dbo].[TblInventoryEffectiveMovementLink] (
@@ -2180,11 +2196,11 @@ IF COL_LENGTH(N'dbo.TblInvoicePaymentPreference', N'ShowPaymentForm') IS NULL AL
 IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [ItemID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Attribute] nvarchar(250) NULL,
-    [CarHajez] nvarchar(250) NULL,
+    [CarHajez] decimal(18,3) NULL DEFAULT 0,
     [CarHajezDate] datetime NULL,
     [CarHajezName] nvarchar(250) NULL,
     [CarIDNo] nvarchar(250) NULL,
-    [CarSale] nvarchar(250) NULL,
+    [CarSale] decimal(18,3) NULL DEFAULT 0,
     [CarSaleDate] datetime NULL,
     [CarSaleName] nvarchar(250) NULL,
     [CarStore] nvarchar(250) NULL,
@@ -2212,8 +2228,8 @@ IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [ItemCurrID] bigint NULL DEFAULT 0,
     [ItemForma] nvarchar(250) NULL,
     [ItemFullName] nvarchar(250) NULL,
-    [ItemHasSerialNumber] nvarchar(250) NULL,
-    [ItemHasSlahia] nvarchar(250) NULL,
+    [ItemHasSerialNumber] decimal(18,3) NULL DEFAULT 0,
+    [ItemHasSlahia] decimal(18,3) NULL DEFAULT 0,
     [ItemImage] varbinary(max) NULL,
     [ItemKham1] nvarchar(250) NULL,
     [ItemKham1Wazn] decimal(18,3) NULL DEFAULT 0,
@@ -2222,18 +2238,18 @@ IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [ItemKham3] nvarchar(250) NULL,
     [ItemKham3Wazn] decimal(18,3) NULL DEFAULT 0,
     [ItemKlasheh] nvarchar(250) NULL,
-    [ItemMelsavel] nvarchar(250) NULL,
-    [ItemMelsavelLow] nvarchar(250) NULL,
+    [ItemMelsavel] decimal(18,3) NULL DEFAULT 0,
+    [ItemMelsavelLow] decimal(18,3) NULL DEFAULT 0,
     [ItemName] nvarchar(max) NULL,
-    [ItemNo] bigint NULL DEFAULT 0,
+    [ItemNo] nvarchar(250) NULL,
     [ItemNote] nvarchar(max) NULL,
-    [ItemOnPay] nvarchar(250) NULL,
+    [ItemOnPay] decimal(18,3) NULL DEFAULT 0,
     [ItemSar] decimal(18,3) NULL DEFAULT 0,
     [ItemSarJ] decimal(18,3) NULL DEFAULT 0,
     [ItemSarJJ] decimal(18,3) NULL DEFAULT 0,
     [ItemSecondName] nvarchar(250) NULL,
-    [ItemStopHaraka] nvarchar(250) NULL,
-    [ItemStopPay] nvarchar(250) NULL,
+    [ItemStopHaraka] decimal(18,3) NULL DEFAULT 0,
+    [ItemStopPay] decimal(18,3) NULL DEFAULT 0,
     [ItemTalabyaPrinter] nvarchar(250) NULL,
     [ItemType] bigint NULL DEFAULT 0,
     [ItemWarning] nvarchar(250) NULL,
@@ -2248,17 +2264,17 @@ IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [RoomCareType] bigint NULL DEFAULT 0,
     [RoomCount] bigint NULL DEFAULT 0,
     [RoomFloor] nvarchar(250) NULL,
-    [RoomNo] bigint NULL DEFAULT 0,
-    [RoomStatus] nvarchar(250) NULL,
+    [RoomNo] nvarchar(250) NULL,
+    [RoomStatus] decimal(18,3) NULL DEFAULT 0,
     [RoomType] bigint NULL DEFAULT 0,
     [SmartDeviceID] bigint NULL DEFAULT 0,
     [Stock] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblItem', N'Attribute') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Attribute] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'CarHajez') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarHajez] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'CarHajez') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarHajez] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'CarHajezDate') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarHajezDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CarHajezName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarHajezName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CarIDNo') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarIDNo] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'CarSale') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarSale] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'CarSale') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarSale] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'CarSaleDate') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarSaleDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CarSaleName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarSaleName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CarStore') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarStore] nvarchar(250) NULL
@@ -2286,8 +2302,8 @@ IF COL_LENGTH(N'dbo.TblItem', N'ItemCost') IS NULL ALTER TABLE [dbo].[TblItem] A
 IF COL_LENGTH(N'dbo.TblItem', N'ItemCurrID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemCurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemForma') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemForma] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemFullName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemFullName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'ItemHasSerialNumber') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemHasSerialNumber] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'ItemHasSlahia') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemHasSlahia] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'ItemHasSerialNumber') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemHasSerialNumber] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'ItemHasSlahia') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemHasSlahia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemImage') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemImage] varbinary(max) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemKham1') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemKham1] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemKham1Wazn') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemKham1Wazn] decimal(18,3) NULL DEFAULT 0
@@ -2296,18 +2312,18 @@ IF COL_LENGTH(N'dbo.TblItem', N'ItemKham2Wazn') IS NULL ALTER TABLE [dbo].[TblIt
 IF COL_LENGTH(N'dbo.TblItem', N'ItemKham3') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemKham3] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemKham3Wazn') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemKham3Wazn] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemKlasheh') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemKlasheh] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'ItemMelsavel') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemMelsavel] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'ItemMelsavelLow') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemMelsavelLow] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'ItemMelsavel') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemMelsavel] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'ItemMelsavelLow') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemMelsavelLow] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemName] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'ItemNo') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'ItemNo') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemNote') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemNote] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'ItemOnPay') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemOnPay] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'ItemOnPay') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemOnPay] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemSar') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemSar] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemSarJ') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemSarJ] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemSarJJ') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemSarJJ] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemSecondName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemSecondName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'ItemStopHaraka') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemStopHaraka] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'ItemStopPay') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemStopPay] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'ItemStopHaraka') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemStopHaraka] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'ItemStopPay') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemStopPay] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemTalabyaPrinter') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemTalabyaPrinter] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemType') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemWarning') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemWarning] nvarchar(250) NULL
@@ -2322,8 +2338,8 @@ IF COL_LENGTH(N'dbo.TblItem', N'MontajColor5') IS NULL ALTER TABLE [dbo].[TblIte
 IF COL_LENGTH(N'dbo.TblItem', N'RoomCareType') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomCareType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'RoomCount') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomCount] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'RoomFloor') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomFloor] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'RoomNo') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblItem', N'RoomStatus') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomStatus] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'RoomNo') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomNo] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'RoomStatus') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomStatus] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'RoomType') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'SmartDeviceID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [SmartDeviceID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'Stock') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Stock] nvarchar(250) NULL
@@ -2333,12 +2349,12 @@ IF OBJECT_ID(N'dbo.TblItemGift', N'U') IS NULL CREATE TABLE [dbo].[TblItemGift] 
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ItemID] bigint NULL DEFAULT 0,
     [ItemIDGift] nvarchar(250) NULL,
-    [ItemKmiaGift] nvarchar(250) NULL,
-    [ItemKmiaToGift] nvarchar(250) NULL)
+    [ItemKmiaGift] decimal(18,3) NULL DEFAULT 0,
+    [ItemKmiaToGift] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblItemGift', N'ItemID') IS NULL ALTER TABLE [dbo].[TblItemGift] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItemGift', N'ItemIDGift') IS NULL ALTER TABLE [dbo].[TblItemGift] ADD [ItemIDGift] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItemGift', N'ItemKmiaGift') IS NULL ALTER TABLE [dbo].[TblItemGift] ADD [ItemKmiaGift] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItemGift', N'ItemKmiaToGift') IS NULL ALTER TABLE [dbo].[TblItemGift] ADD [ItemKmiaToGift] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItemGift', N'ItemKmiaGift') IS NULL ALTER TABLE [dbo].[TblItemGift] ADD [ItemKmiaGift] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItemGift', N'ItemKmiaToGift') IS NULL ALTER TABLE [dbo].[TblItemGift] ADD [ItemKmiaToGift] decimal(18,3) NULL DEFAULT 0
 
 --[TblItemImportLedger]
 IF OBJECT_ID(N'dbo.TblItemImportLedger', N'U') IS NULL CREATE TABLE [dbo].[TblItemImportLedger] (
@@ -2419,8 +2435,8 @@ IF COL_LENGTH(N'dbo.TblItemShortcutPage', N'SheetID') IS NULL ALTER TABLE [dbo].
 IF OBJECT_ID(N'dbo.TblKhedma', N'U') IS NULL CREATE TABLE [dbo].[TblKhedma] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Advice] nvarchar(250) NULL,
-    [Alkhasm] nvarchar(250) NULL,
-    [Alsafy] nvarchar(250) NULL,
+    [Alkhasm] decimal(18,3) NULL DEFAULT 0,
+    [Alsafy] decimal(18,3) NULL DEFAULT 0,
     [ChCompany] bit NULL DEFAULT 0,
     [ChPrivate] bit NULL DEFAULT 0,
     [ComNo] bigint NULL DEFAULT 0,
@@ -2458,13 +2474,13 @@ IF OBJECT_ID(N'dbo.TblKhedma', N'U') IS NULL CREATE TABLE [dbo].[TblKhedma] (
     [TotalAlmadfo] decimal(18,3) NULL DEFAULT 0,
     [UltraSound] nvarchar(250) NULL,
     [UserName] nvarchar(250) NULL,
-    [VisitDon] nvarchar(250) NULL,
+    [VisitDon] decimal(18,3) NULL DEFAULT 0,
     [VisitFatra] nvarchar(250) NULL,
     [VisitNo] bigint NULL DEFAULT 0,
     [VisitType] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblKhedma', N'Advice') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Advice] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblKhedma', N'Alkhasm') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Alkhasm] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblKhedma', N'Alsafy') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Alsafy] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblKhedma', N'Alkhasm') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Alkhasm] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblKhedma', N'Alsafy') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Alsafy] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'ChCompany') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [ChCompany] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'ChPrivate') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [ChPrivate] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'ComNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [ComNo] bigint NULL DEFAULT 0
@@ -2502,7 +2518,7 @@ IF COL_LENGTH(N'dbo.TblKhedma', N'Total') IS NULL ALTER TABLE [dbo].[TblKhedma] 
 IF COL_LENGTH(N'dbo.TblKhedma', N'TotalAlmadfo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [TotalAlmadfo] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'UltraSound') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [UltraSound] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'UserName') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [UserName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblKhedma', N'VisitDon') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [VisitDon] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblKhedma', N'VisitDon') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [VisitDon] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'VisitFatra') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [VisitFatra] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'VisitNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [VisitNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'VisitType') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [VisitType] bigint NULL DEFAULT 0
@@ -2703,7 +2719,7 @@ IF OBJECT_ID(N'dbo.TblLabInstrument', N'U') IS NULL CREATE TABLE [dbo].[TblLabIn
     [IsActive] bit NULL DEFAULT 0,
     [IsListening] bit NULL DEFAULT 0,
     [LastMessageAt] datetime NULL,
-    [ListenPort] nvarchar(250) NULL,
+    [ListenPort] decimal(18,3) NULL DEFAULT 0,
     [ModelName] nvarchar(250) NULL,
     [Protocol] nvarchar(250) NULL,
     [SaveDate] date NULL,
@@ -2723,7 +2739,7 @@ IF COL_LENGTH(N'dbo.TblLabInstrument', N'InstrumentName') IS NULL ALTER TABLE [d
 IF COL_LENGTH(N'dbo.TblLabInstrument', N'IsActive') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [IsActive] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabInstrument', N'IsListening') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [IsListening] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabInstrument', N'LastMessageAt') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [LastMessageAt] datetime NULL
-IF COL_LENGTH(N'dbo.TblLabInstrument', N'ListenPort') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [ListenPort] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblLabInstrument', N'ListenPort') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [ListenPort] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabInstrument', N'ModelName') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [ModelName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabInstrument', N'Protocol') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [Protocol] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabInstrument', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [SaveDate] date NULL
@@ -2836,7 +2852,7 @@ IF OBJECT_ID(N'dbo.TblLabReagentLot', N'U') IS NULL CREATE TABLE [dbo].[TblLabRe
     [Del] int NULL DEFAULT 0,
     [ExpiryDate] datetime NULL,
     [IsActive] bit NULL DEFAULT 0,
-    [LotNumber] bigint NULL DEFAULT 0,
+    [LotNumber] nvarchar(250) NULL,
     [ProfileID] bigint NULL DEFAULT 0,
     [ReagentName] nvarchar(250) NULL,
     [SaveDate] date NULL,
@@ -2845,7 +2861,7 @@ IF OBJECT_ID(N'dbo.TblLabReagentLot', N'U') IS NULL CREATE TABLE [dbo].[TblLabRe
 IF COL_LENGTH(N'dbo.TblLabReagentLot', N'Del') IS NULL ALTER TABLE [dbo].[TblLabReagentLot] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabReagentLot', N'ExpiryDate') IS NULL ALTER TABLE [dbo].[TblLabReagentLot] ADD [ExpiryDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblLabReagentLot', N'IsActive') IS NULL ALTER TABLE [dbo].[TblLabReagentLot] ADD [IsActive] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabReagentLot', N'LotNumber') IS NULL ALTER TABLE [dbo].[TblLabReagentLot] ADD [LotNumber] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabReagentLot', N'LotNumber') IS NULL ALTER TABLE [dbo].[TblLabReagentLot] ADD [LotNumber] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabReagentLot', N'ProfileID') IS NULL ALTER TABLE [dbo].[TblLabReagentLot] ADD [ProfileID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabReagentLot', N'ReagentName') IS NULL ALTER TABLE [dbo].[TblLabReagentLot] ADD [ReagentName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabReagentLot', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabReagentLot] ADD [SaveDate] date NULL
@@ -3373,7 +3389,7 @@ IF OBJECT_ID(N'dbo.TblMainDeviceClaim', N'U') IS NULL CREATE TABLE [dbo].[TblMai
     [DeviceFingerprint] nvarchar(250) NULL,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
-    [Generation] nvarchar(250) NULL,
+    [Generation] decimal(18,3) NULL DEFAULT 0,
     [HostMode] nvarchar(250) NULL,
     [Id] tinyint NULL DEFAULT 0,
     [LastBackupState] bigint NULL DEFAULT 0,
@@ -3392,7 +3408,7 @@ IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'ClaimedUtc') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'DeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [DeviceFingerprint] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [EditTime] time(7) NULL
-IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'Generation') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [Generation] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'Generation') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [Generation] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'HostMode') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [HostMode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'Id') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [Id] tinyint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LastBackupState') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LastBackupState] bigint NULL DEFAULT 0
@@ -3629,12 +3645,12 @@ IF OBJECT_ID(N'dbo.TblMarbleCutWage', N'U') IS NULL CREATE TABLE [dbo].[TblMarbl
     [GroupID] bigint NULL DEFAULT 0,
     [ItemNisbaID] bigint NULL DEFAULT 0,
     [MaterialLineID] bigint NULL DEFAULT 0,
-    [NetMaterialCurrency] nvarchar(250) NULL,
+    [NetMaterialCurrency] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [TechnicianName] nvarchar(250) NULL,
     [TechnicianTreeID] bigint NULL DEFAULT 0,
-    [WageBase] nvarchar(250) NULL,
+    [WageBase] decimal(18,3) NULL DEFAULT 0,
     [WageCurrency] nvarchar(250) NULL,
     [WageKind] bigint NULL DEFAULT 0,
     [WageQuantity] decimal(18,3) NULL DEFAULT 0,
@@ -3648,12 +3664,12 @@ IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'FatoraID') IS NULL ALTER TABLE [dbo].[T
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'GroupID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [GroupID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'ItemNisbaID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [ItemNisbaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'MaterialLineID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [MaterialLineID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'NetMaterialCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [NetMaterialCurrency] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'NetMaterialCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [NetMaterialCurrency] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'TechnicianName') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [TechnicianName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'TechnicianTreeID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [TechnicianTreeID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'WageBase') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [WageBase] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'WageBase') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [WageBase] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'WageCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [WageCurrency] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'WageKind') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [WageKind] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'WageQuantity') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [WageQuantity] decimal(18,3) NULL DEFAULT 0
@@ -3720,7 +3736,7 @@ IF OBJECT_ID(N'dbo.TblMarbleGroup', N'U') IS NULL CREATE TABLE [dbo].[TblMarbleG
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [SketchMarkup] nvarchar(250) NULL,
-    [SourceBarcodeID] nvarchar(250) NULL,
+    [SourceBarcodeID] decimal(18,3) NULL DEFAULT 0,
     [ThicknessCm] nvarchar(250) NULL,
     [Version] nvarchar(250) NULL,
     [WidthCm] decimal(18,3) NULL DEFAULT 0)
@@ -3742,7 +3758,7 @@ IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SaveDate') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SketchMarkup') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SketchMarkup] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SourceBarcodeID') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SourceBarcodeID] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SourceBarcodeID') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SourceBarcodeID] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'ThicknessCm') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [ThicknessCm] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'Version') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [Version] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'WidthCm') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [WidthCm] decimal(18,3) NULL DEFAULT 0
@@ -3764,7 +3780,7 @@ IF OBJECT_ID(N'dbo.TblMarbleOperation', N'U') IS NULL CREATE TABLE [dbo].[TblMar
     [InvoiceLineID] bigint NULL DEFAULT 0,
     [ManualSalesQuantity] decimal(18,3) NULL DEFAULT 0,
     [ManualWageQuantity] decimal(18,3) NULL DEFAULT 0,
-    [NetServiceCurrency] nvarchar(250) NULL,
+    [NetServiceCurrency] decimal(18,3) NULL DEFAULT 0,
     [NewOperation] nvarchar(250) NULL,
     [OldOperation] nvarchar(250) NULL,
     [OperationID] bigint NULL DEFAULT 0,
@@ -3779,7 +3795,7 @@ IF OBJECT_ID(N'dbo.TblMarbleOperation', N'U') IS NULL CREATE TABLE [dbo].[TblMar
     [SketchMarkup] nvarchar(250) NULL,
     [TechnicianName] nvarchar(250) NULL,
     [TechnicianTreeID] bigint NULL DEFAULT 0,
-    [WageBase] nvarchar(250) NULL,
+    [WageBase] decimal(18,3) NULL DEFAULT 0,
     [WageCurrency] nvarchar(250) NULL,
     [WageKind] bigint NULL DEFAULT 0,
     [WageQuantity] decimal(18,3) NULL DEFAULT 0,
@@ -3800,7 +3816,7 @@ IF COL_LENGTH(N'dbo.TblMarbleOperation', N'GroupID') IS NULL ALTER TABLE [dbo].[
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'InvoiceLineID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [InvoiceLineID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'ManualSalesQuantity') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [ManualSalesQuantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'ManualWageQuantity') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [ManualWageQuantity] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleOperation', N'NetServiceCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [NetServiceCurrency] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMarbleOperation', N'NetServiceCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [NetServiceCurrency] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'NewOperation') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [NewOperation] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'OldOperation') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [OldOperation] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'OperationID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [OperationID] bigint NULL DEFAULT 0
@@ -3815,7 +3831,7 @@ IF COL_LENGTH(N'dbo.TblMarbleOperation', N'ServiceName') IS NULL ALTER TABLE [db
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'SketchMarkup') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [SketchMarkup] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'TechnicianName') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [TechnicianName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'TechnicianTreeID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [TechnicianTreeID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleOperation', N'WageBase') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [WageBase] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMarbleOperation', N'WageBase') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [WageBase] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'WageCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [WageCurrency] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'WageKind') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [WageKind] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'WageQuantity') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [WageQuantity] decimal(18,3) NULL DEFAULT 0
@@ -4048,7 +4064,7 @@ IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'Temperature') IS NULL ALTER TABLE 
 IF OBJECT_ID(N'dbo.TblMedicalPrescription', N'U') IS NULL CREATE TABLE [dbo].[TblMedicalPrescription] (
     [PrescriptionID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ChartGeneratedAt] datetime NULL,
-    [ChartVersion] nvarchar(250) NULL,
+    [ChartVersion] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
@@ -4066,7 +4082,7 @@ IF OBJECT_ID(N'dbo.TblMedicalPrescription', N'U') IS NULL CREATE TABLE [dbo].[Tb
     [SickNo] bigint NULL DEFAULT 0,
     [Status] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblMedicalPrescription', N'ChartGeneratedAt') IS NULL ALTER TABLE [dbo].[TblMedicalPrescription] ADD [ChartGeneratedAt] datetime NULL
-IF COL_LENGTH(N'dbo.TblMedicalPrescription', N'ChartVersion') IS NULL ALTER TABLE [dbo].[TblMedicalPrescription] ADD [ChartVersion] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMedicalPrescription', N'ChartVersion') IS NULL ALTER TABLE [dbo].[TblMedicalPrescription] ADD [ChartVersion] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalPrescription', N'Del') IS NULL ALTER TABLE [dbo].[TblMedicalPrescription] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalPrescription', N'DocNo') IS NULL ALTER TABLE [dbo].[TblMedicalPrescription] ADD [DocNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalPrescription', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMedicalPrescription] ADD [EditDate] date NULL
@@ -4255,6 +4271,7 @@ IF OBJECT_ID(N'dbo.TblNisba', N'U') IS NULL CREATE TABLE [dbo].[TblNisba] (
     [EditDate] date NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [EiadaNo] bigint NULL DEFAULT 0,
+    [EiadaTypeNo] bigint NULL DEFAULT 0,
     [ExamNo] bigint NULL DEFAULT 0,
     [PriceNo] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
@@ -4267,6 +4284,7 @@ IF COL_LENGTH(N'dbo.TblNisba', N'DocNo') IS NULL ALTER TABLE [dbo].[TblNisba] AD
 IF COL_LENGTH(N'dbo.TblNisba', N'EditDate') IS NULL ALTER TABLE [dbo].[TblNisba] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblNisba', N'EditUser') IS NULL ALTER TABLE [dbo].[TblNisba] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblNisba', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblNisba] ADD [EiadaNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblNisba', N'EiadaTypeNo') IS NULL ALTER TABLE [dbo].[TblNisba] ADD [EiadaTypeNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblNisba', N'ExamNo') IS NULL ALTER TABLE [dbo].[TblNisba] ADD [ExamNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblNisba', N'PriceNo') IS NULL ALTER TABLE [dbo].[TblNisba] ADD [PriceNo] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblNisba', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblNisba] ADD [SaveDate] date NULL
@@ -4373,7 +4391,7 @@ IF OBJECT_ID(N'dbo.TblPartyContact', N'U') IS NULL CREATE TABLE [dbo].[TblPartyC
     [Note] nvarchar(max) NULL,
     [PartyID] bigint NULL DEFAULT 0,
     [Phone] nvarchar(250) NULL,
-    [Preferred] nvarchar(250) NULL,
+    [Preferred] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -4390,7 +4408,7 @@ IF COL_LENGTH(N'dbo.TblPartyContact', N'EditUser') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblPartyContact', N'Note') IS NULL ALTER TABLE [dbo].[TblPartyContact] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblPartyContact', N'PartyID') IS NULL ALTER TABLE [dbo].[TblPartyContact] ADD [PartyID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPartyContact', N'Phone') IS NULL ALTER TABLE [dbo].[TblPartyContact] ADD [Phone] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblPartyContact', N'Preferred') IS NULL ALTER TABLE [dbo].[TblPartyContact] ADD [Preferred] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblPartyContact', N'Preferred') IS NULL ALTER TABLE [dbo].[TblPartyContact] ADD [Preferred] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPartyContact', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblPartyContact] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblPartyContact', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblPartyContact] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblPartyContact', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblPartyContact] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -4448,7 +4466,7 @@ IF OBJECT_ID(N'dbo.TblPatientClinicalForm', N'U') IS NULL CREATE TABLE [dbo].[Tb
     [SickNo] bigint NULL DEFAULT 0,
     [SignedDate] datetime NULL,
     [SignedTime] datetime NULL,
-    [SignedUser] nvarchar(250) NULL,
+    [SignedUser] decimal(18,3) NULL DEFAULT 0,
     [VersionNo] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblPatientClinicalForm', N'Del') IS NULL ALTER TABLE [dbo].[TblPatientClinicalForm] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPatientClinicalForm', N'EditDate') IS NULL ALTER TABLE [dbo].[TblPatientClinicalForm] ADD [EditDate] date NULL
@@ -4465,7 +4483,7 @@ IF COL_LENGTH(N'dbo.TblPatientClinicalForm', N'SaveUser') IS NULL ALTER TABLE [d
 IF COL_LENGTH(N'dbo.TblPatientClinicalForm', N'SickNo') IS NULL ALTER TABLE [dbo].[TblPatientClinicalForm] ADD [SickNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPatientClinicalForm', N'SignedDate') IS NULL ALTER TABLE [dbo].[TblPatientClinicalForm] ADD [SignedDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblPatientClinicalForm', N'SignedTime') IS NULL ALTER TABLE [dbo].[TblPatientClinicalForm] ADD [SignedTime] datetime NULL
-IF COL_LENGTH(N'dbo.TblPatientClinicalForm', N'SignedUser') IS NULL ALTER TABLE [dbo].[TblPatientClinicalForm] ADD [SignedUser] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblPatientClinicalForm', N'SignedUser') IS NULL ALTER TABLE [dbo].[TblPatientClinicalForm] ADD [SignedUser] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPatientClinicalForm', N'VersionNo') IS NULL ALTER TABLE [dbo].[TblPatientClinicalForm] ADD [VersionNo] nvarchar(250) NULL
 
 --[TblPatientClinicalFormApproval]
@@ -4671,11 +4689,13 @@ IF COL_LENGTH(N'dbo.TblPrice', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblPrice]
 IF OBJECT_ID(N'dbo.TblPriceExam', N'U') IS NULL CREATE TABLE [dbo].[TblPriceExam] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ComNisba] nvarchar(250) NULL,
+    [ComNo] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [DocNisba] nvarchar(250) NULL,
     [EiadaNo] bigint NULL DEFAULT 0,
+    [EiadaTypeNo] bigint NULL DEFAULT 0,
     [ExamCount] bigint NULL DEFAULT 0,
     [ExamMelsavel] nvarchar(250) NULL,
     [ExamNo] bigint NULL DEFAULT 0,
@@ -4684,11 +4704,13 @@ IF OBJECT_ID(N'dbo.TblPriceExam', N'U') IS NULL CREATE TABLE [dbo].[TblPriceExam
     [PriceExamNo] decimal(18,3) NULL DEFAULT 0,
     [SickNisba] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblPriceExam', N'ComNisba') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ComNisba] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblPriceExam', N'ComNo') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ComNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPriceExam', N'Del') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPriceExam', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblPriceExam', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [DeleteUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPriceExam', N'DocNisba') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [DocNisba] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPriceExam', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [EiadaNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPriceExam', N'EiadaTypeNo') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [EiadaTypeNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPriceExam', N'ExamCount') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ExamCount] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPriceExam', N'ExamMelsavel') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ExamMelsavel] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPriceExam', N'ExamNo') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ExamNo] bigint NULL DEFAULT 0
@@ -4774,10 +4796,10 @@ IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSet
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [ElkhsmMenHesabarhanBahz] bit NULL DEFAULT 0,
-    [EndSession] bigint NULL DEFAULT 0,
+    [EndSession] decimal(18,3) NULL DEFAULT 0,
     [EntajCostQema] decimal(18,3) NULL DEFAULT 0,
     [EnterFatoraGarmetra] int NULL DEFAULT 0,
-    [EnterProject] nvarchar(250) NULL,
+    [EnterProject] decimal(18,3) NULL DEFAULT 0,
     [EnterTreeCost] int NULL DEFAULT 0,
     [EventTime] decimal(18,3) NULL DEFAULT 0,
     [GroupTalabyaPrinter] bit NULL,
@@ -4791,14 +4813,14 @@ IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSet
     [HospitalPharmacySheetID] bigint NULL DEFAULT 0,
     [HospitalStructuredPrescription] bit NULL DEFAULT 0,
     [KeyDr] nvarchar(250) NULL,
-    [LabExternalBilling] nvarchar(250) NULL,
-    [LabExternalPostJournal] nvarchar(250) NULL,
-    [LabExternalPriceSource] decimal(18,3) NULL DEFAULT 0,
+    [LabExternalBilling] int NULL DEFAULT 0,
+    [LabExternalPostJournal] int NULL DEFAULT 0,
+    [LabExternalPriceSource] int NULL DEFAULT 0,
     [LabLabelPrinter] nvarchar(250) NULL,
-    [LabLabelsAtReception] nvarchar(250) NULL,
-    [LegacyOrderLinkUi] nvarchar(250) NULL,
+    [LabLabelsAtReception] int NULL DEFAULT 0,
+    [LegacyOrderLinkUi] int NULL DEFAULT 0,
     [ManufacturingEffectiveCorrection] bit NULL,
-    [MarbleCatalogVersion] nvarchar(250) NULL,
+    [MarbleCatalogVersion] decimal(18,3) NULL DEFAULT 0,
     [MarbleExpenseTreeID] bigint NULL DEFAULT 0,
     [MarbleJournalSheetID] bigint NULL DEFAULT 0,
     [MarbleSchemaReady] bit NULL DEFAULT 0,
@@ -4806,11 +4828,11 @@ IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSet
     [NewAfterSave] bit NULL DEFAULT 0,
     [OrderApprovalLimit] decimal(18,3) NULL DEFAULT 0,
     [OrderAutoPermit] bit NULL,
-    [OrderIssueInvoiceSheet] nvarchar(250) NULL,
+    [OrderIssueInvoiceSheet] int NULL DEFAULT 0,
     [OrderProductionCreditTree] decimal(18,3) NULL DEFAULT 0,
-    [OrderProductionSheet] nvarchar(250) NULL,
-    [OrderProductionValuation] nvarchar(250) NULL,
-    [OrderReceiptInvoiceSheet] nvarchar(250) NULL,
+    [OrderProductionSheet] int NULL DEFAULT 0,
+    [OrderProductionValuation] int NULL DEFAULT 0,
+    [OrderReceiptInvoiceSheet] int NULL DEFAULT 0,
     [PaperType] int NULL DEFAULT 0,
     [PrintAfterSave] int NULL DEFAULT 0,
     [PrintFatoraDirect] bit NULL DEFAULT 0,
@@ -4837,7 +4859,7 @@ IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSet
     [ShowSadadForm] bit NULL DEFAULT 0,
     [ShowTreeAsTreeCost] bit NULL DEFAULT 0,
     [ShowUserShortCutButton] bit NULL DEFAULT 0,
-    [SilaClassicShell] nvarchar(250) NULL,
+    [SilaClassicShell] int NULL DEFAULT 0,
     [SkipCheackItemMelsavel] bit NULL DEFAULT 0,
     [SkipSetItemOrHesabMelsavel] bigint NULL DEFAULT 0,
     [SMSApiKey] nvarchar(250) NULL,
@@ -4929,10 +4951,10 @@ IF COL_LENGTH(N'dbo.TblProgSetting', N'EditDate') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblProgSetting', N'EditTime') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'EditUser') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ElkhsmMenHesabarhanBahz') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ElkhsmMenHesabarhanBahz] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'EndSession') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EndSession] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'EndSession') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EndSession] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'EntajCostQema') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EntajCostQema] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'EnterFatoraGarmetra') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EnterFatoraGarmetra] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'EnterProject') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EnterProject] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'EnterProject') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EnterProject] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'EnterTreeCost') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EnterTreeCost] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'EventTime') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EventTime] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'GroupTalabyaPrinter') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [GroupTalabyaPrinter] bit NULL
@@ -4946,14 +4968,14 @@ IF COL_LENGTH(N'dbo.TblProgSetting', N'HospitalMedicationOverdueMinutes') IS NUL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'HospitalPharmacySheetID') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [HospitalPharmacySheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'HospitalStructuredPrescription') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [HospitalStructuredPrescription] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'KeyDr') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [KeyDr] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'LabExternalBilling') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabExternalBilling] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'LabExternalPostJournal') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabExternalPostJournal] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'LabExternalPriceSource') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabExternalPriceSource] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'LabExternalBilling') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabExternalBilling] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'LabExternalPostJournal') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabExternalPostJournal] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'LabExternalPriceSource') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabExternalPriceSource] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'LabLabelPrinter') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabLabelPrinter] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'LabLabelsAtReception') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabLabelsAtReception] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'LegacyOrderLinkUi') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LegacyOrderLinkUi] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'LabLabelsAtReception') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabLabelsAtReception] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'LegacyOrderLinkUi') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LegacyOrderLinkUi] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ManufacturingEffectiveCorrection') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ManufacturingEffectiveCorrection] bit NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'MarbleCatalogVersion') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [MarbleCatalogVersion] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'MarbleCatalogVersion') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [MarbleCatalogVersion] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'MarbleExpenseTreeID') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [MarbleExpenseTreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'MarbleJournalSheetID') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [MarbleJournalSheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'MarbleSchemaReady') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [MarbleSchemaReady] bit NULL DEFAULT 0
@@ -4961,11 +4983,11 @@ IF COL_LENGTH(N'dbo.TblProgSetting', N'MezanCode') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblProgSetting', N'NewAfterSave') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [NewAfterSave] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderApprovalLimit') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderApprovalLimit] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderAutoPermit') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderAutoPermit] bit NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderIssueInvoiceSheet') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderIssueInvoiceSheet] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderIssueInvoiceSheet') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderIssueInvoiceSheet] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderProductionCreditTree') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderProductionCreditTree] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderProductionSheet') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderProductionSheet] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderProductionValuation') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderProductionValuation] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderReceiptInvoiceSheet') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderReceiptInvoiceSheet] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderProductionSheet') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderProductionSheet] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderProductionValuation') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderProductionValuation] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderReceiptInvoiceSheet') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderReceiptInvoiceSheet] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'PaperType') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [PaperType] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'PrintAfterSave') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [PrintAfterSave] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'PrintFatoraDirect') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [PrintFatoraDirect] bit NULL DEFAULT 0
@@ -4992,7 +5014,7 @@ IF COL_LENGTH(N'dbo.TblProgSetting', N'ShowMaxUnityKmia') IS NULL ALTER TABLE [d
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ShowSadadForm') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ShowSadadForm] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ShowTreeAsTreeCost') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ShowTreeAsTreeCost] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ShowUserShortCutButton') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ShowUserShortCutButton] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'SilaClassicShell') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SilaClassicShell] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'SilaClassicShell') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SilaClassicShell] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SkipCheackItemMelsavel') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SkipCheackItemMelsavel] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SkipSetItemOrHesabMelsavel') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SkipSetItemOrHesabMelsavel] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SMSApiKey') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SMSApiKey] nvarchar(250) NULL
@@ -5098,8 +5120,8 @@ IF OBJECT_ID(N'dbo.TblProjectItem', N'U') IS NULL CREATE TABLE [dbo].[TblProject
     [EditUser] bigint NULL DEFAULT 0,
     [HideItem] bit NULL DEFAULT 0,
     [ItemName] nvarchar(max) NULL,
-    [ItemNo] bigint NULL DEFAULT 0,
-    [LastAlertThreshold] nvarchar(250) NULL,
+    [ItemNo] nvarchar(250) NULL,
+    [LastAlertThreshold] decimal(18,3) NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [PlannedCost] decimal(18,3) NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
@@ -5116,8 +5138,8 @@ IF COL_LENGTH(N'dbo.TblProjectItem', N'EditTime') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblProjectItem', N'EditUser') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProjectItem', N'HideItem') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [HideItem] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProjectItem', N'ItemName') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [ItemName] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblProjectItem', N'ItemNo') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [ItemNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProjectItem', N'LastAlertThreshold') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [LastAlertThreshold] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProjectItem', N'ItemNo') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [ItemNo] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProjectItem', N'LastAlertThreshold') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [LastAlertThreshold] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProjectItem', N'Note') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblProjectItem', N'PlannedCost') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [PlannedCost] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProjectItem', N'ProjectID') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [ProjectID] bigint NULL DEFAULT 0
@@ -5135,7 +5157,7 @@ IF OBJECT_ID(N'dbo.TblPurchaseVariance', N'U') IS NULL CREATE TABLE [dbo].[TblPu
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
-    [Difference] nvarchar(250) NULL,
+    [Difference] decimal(18,3) NULL DEFAULT 0,
     [DifferencePercent] decimal(18,3) NULL DEFAULT 0,
     [InvoiceDocType] bigint NULL DEFAULT 0,
     [InvoicedPrice] decimal(18,3) NULL DEFAULT 0,
@@ -5162,7 +5184,7 @@ IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'Del') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [DeleteUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'Difference') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [Difference] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'Difference') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [Difference] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'DifferencePercent') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [DifferencePercent] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'InvoiceDocType') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [InvoiceDocType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'InvoicedPrice') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [InvoicedPrice] decimal(18,3) NULL DEFAULT 0
@@ -5271,7 +5293,7 @@ IF OBJECT_ID(N'dbo.TblQaidNo', N'U') IS NULL CREATE TABLE [dbo].[TblQaidNo] (
     [ProjectID] bigint NULL DEFAULT 0,
     [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidDate] datetime NULL,
-    [QaidDon] bigint NULL DEFAULT 0,
+    [QaidDon] decimal(18,3) NULL DEFAULT 0,
     [QaidNote] nvarchar(max) NULL,
     [QaidSheetID] bigint NULL DEFAULT 0,
     [ReminderDate] datetime NULL,
@@ -5303,7 +5325,7 @@ IF COL_LENGTH(N'dbo.TblQaidNo', N'KeyId') IS NULL ALTER TABLE [dbo].[TblQaidNo] 
 IF COL_LENGTH(N'dbo.TblQaidNo', N'ProjectID') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [ProjectID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'ProjectItemID') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [ProjectItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'QaidDate') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [QaidDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblQaidNo', N'QaidDon') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [QaidDon] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblQaidNo', N'QaidDon') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [QaidDon] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'QaidNote') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [QaidNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'QaidSheetID') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [QaidSheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'ReminderDate') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [ReminderDate] datetime NULL
@@ -5332,7 +5354,7 @@ IF OBJECT_ID(N'dbo.TblReminder', N'U') IS NULL CREATE TABLE [dbo].[TblReminder] 
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
-    [SnoozeUntil] nvarchar(250) NULL,
+    [SnoozeUntil] datetime NULL,
     [SourceID] bigint NULL DEFAULT 0,
     [SourceKind] nvarchar(50) NULL,
     [SourceSheetID] bigint NULL DEFAULT 0,
@@ -5353,7 +5375,7 @@ IF COL_LENGTH(N'dbo.TblReminder', N'RecipientReadAt') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblReminder', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SaveUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblReminder', N'SnoozeUntil') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SnoozeUntil] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblReminder', N'SnoozeUntil') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SnoozeUntil] datetime NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'SourceID') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SourceID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblReminder', N'SourceKind') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SourceKind] nvarchar(50) NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'SourceSheetID') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SourceSheetID] bigint NULL DEFAULT 0
@@ -5549,59 +5571,87 @@ IF OBJECT_ID(N'dbo.TblSerialNumber', N'U') IS NULL CREATE TABLE [dbo].[TblSerial
     [FatoraID] bigint NULL DEFAULT 0,
     [ItemIDNumber] bigint NULL DEFAULT 0,
     [SerialItemID] nvarchar(250) NULL,
-    [SerialKmiaPay] nvarchar(250) NULL,
-    [SerialKmiaShra] nvarchar(250) NULL,
+    [SerialKmiaPay] decimal(18,3) NULL DEFAULT 0,
+    [SerialKmiaShra] decimal(18,3) NULL DEFAULT 0,
     [SerialNumber] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'ItemIDNumber') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [ItemIDNumber] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialItemID') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialItemID] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialKmiaPay') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialKmiaPay] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialKmiaShra') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialKmiaShra] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialKmiaPay') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialKmiaPay] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialKmiaShra') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialKmiaShra] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialNumber') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialNumber] nvarchar(250) NULL
 
 --[TblSheet]
 IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [SheetID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AllowFatoraItemGroupSheet] bit NULL DEFAULT 0,
-    [BillingPolicy] nvarchar(250) NULL,
+    [BillingPolicy] decimal(18,3) NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CardKhazenaID] bigint NULL DEFAULT 0,
+    [ChEsalSarfDriver] bit NULL DEFAULT 0,
+    [ChFatoraBarcode] bit NULL DEFAULT 0,
+    [ChFatoraLiveEnter] bit NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
+    [DocumentSing] nvarchar(250) NULL,
     [DocumentType] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [EsalCurrID] bigint NULL DEFAULT 0,
+    [EsalHajezCurrID] bigint NULL DEFAULT 0,
+    [EsalHajezPrintCopy] decimal(18,3) NULL DEFAULT 0,
+    [EsalHajezTreeCostID] bigint NULL DEFAULT 0,
+    [EsalHajezTreeID_da] bigint NULL DEFAULT 0,
+    [EsalHajezTreeID_da2] bigint NULL DEFAULT 0,
+    [EsalHajezTreeID_ma] bigint NULL DEFAULT 0,
+    [EsalHajezTreeID_ma2] bigint NULL DEFAULT 0,
+    [EsalTreeCostID_da] bigint NULL DEFAULT 0,
+    [EsalTreeCostID_ma] bigint NULL DEFAULT 0,
     [EsalTreeID_da] bigint NULL DEFAULT 0,
     [EsalTreeID_da2] bigint NULL DEFAULT 0,
     [EsalTreeID_ma] bigint NULL DEFAULT 0,
     [EsalTreeID_ma2] bigint NULL DEFAULT 0,
-    [Fatora_Hajez] nvarchar(250) NULL,
-    [Fatora_Hotel] nvarchar(250) NULL,
-    [Fatora_Masrof] nvarchar(250) NULL,
-    [Fatora_Resturant] nvarchar(250) NULL,
+    [Fatora_DeviceFix] bit NULL DEFAULT 0,
+    [Fatora_Hajez] decimal(18,3) NULL DEFAULT 0,
+    [Fatora_Hotel] decimal(18,3) NULL DEFAULT 0,
+    [Fatora_Masrof] decimal(18,3) NULL DEFAULT 0,
+    [Fatora_POS] bit NULL DEFAULT 0,
+    [Fatora_Resturant] decimal(18,3) NULL DEFAULT 0,
+    [FatoraAddSarNisba] decimal(18,3) NULL DEFAULT 0,
+    [FatoraBottomNote] nvarchar(max) NULL,
     [FatoraCurrID] bigint NULL DEFAULT 0,
     [FatoraEntajStoreID] bigint NULL DEFAULT 0,
+    [FatoraMandobSarNisba] decimal(18,3) NULL DEFAULT 0,
+    [FatoraNaqdyAjel] nvarchar(250) NULL,
     [FatoraSarType] bigint NULL DEFAULT 0,
     [FatoraStoreID] bigint NULL DEFAULT 0,
     [FatoraTreeCostID] bigint NULL DEFAULT 0,
+    [FatoraTreeID_Mandob] bigint NULL DEFAULT 0,
+    [HideFatoraDetails] bit NULL DEFAULT 0,
     [ID] bigint NULL DEFAULT 0,
     [IsMainBranch] bit NULL DEFAULT 0,
+    [IsQaidFirst] bit NULL DEFAULT 0,
     [KhazenaID] bigint NULL DEFAULT 0,
     [LoanTo] nvarchar(250) NULL,
     [LoanUtc] datetime NULL,
+    [NewAfterSave] bit NULL DEFAULT 0,
     [NextNumber] bigint NULL DEFAULT 0,
     [NumberPadding] nvarchar(250) NULL,
     [NumberPrefix] nvarchar(250) NULL,
     [NumberYear] int NULL DEFAULT 0,
-    [NumberYearly] nvarchar(250) NULL,
+    [NumberYearly] decimal(18,3) NULL DEFAULT 0,
     [OpeningBank] decimal(18,3) NULL DEFAULT 0,
     [OpeningCash] decimal(18,3) NULL DEFAULT 0,
-    [OrderWorkflow] nvarchar(250) NULL,
+    [OrderWorkflow] decimal(18,3) NULL DEFAULT 0,
     [Padding] nvarchar(250) NULL,
+    [PaperType] bigint NULL DEFAULT 0,
+    [PrintAfterSave] bit NULL DEFAULT 0,
+    [PrintFatoraDirect] bit NULL DEFAULT 0,
+    [PrintFatoraTaslem] decimal(18,3) NULL DEFAULT 0,
+    [QaidBottomNote] nvarchar(max) NULL,
     [QaidCurrID] bigint NULL DEFAULT 0,
     [QaidDocumentSing] nvarchar(250) NULL,
     [QaidSheetID] bigint NULL DEFAULT 0,
@@ -5610,69 +5660,111 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [SheetName] nvarchar(max) NULL,
+    [SheetOrderWorkflow] bit NULL DEFAULT 0,
     [ShiftID] bigint NULL DEFAULT 0,
     [ShowAlbaad] bit NULL DEFAULT 0,
+    [ShowMaxUnityKmia] bit NULL DEFAULT 0,
+    [ShowSadadForm] bit NULL DEFAULT 0,
+    [SkipCheackItemMelsavel] bit NULL DEFAULT 0,
     [SkipSetItemOrHesabMelsavel] bigint NULL DEFAULT 0,
+    [StopAutoSelectUnity] bit NULL DEFAULT 0,
     [StopFatoraCostSale] bit NULL DEFAULT 0,
     [StopFatoraHaraka] bit NULL DEFAULT 0,
     [StopFatoraQaid] bigint NULL DEFAULT 0,
+    [StopUserHistory] bit NULL DEFAULT 0,
     [TblNoName] nvarchar(250) NULL,
     [TreeID_AjezFaiedStore] bigint NULL DEFAULT 0,
     [TreeID_AlKhasmAlMasmoh] bigint NULL DEFAULT 0,
     [TreeID_AlKhasmAlMoktasab] bigint NULL DEFAULT 0,
     [TreeID_AlKhasmAlMoktasab1] bigint NULL DEFAULT 0,
+    [TreeID_BaladyNisba] bigint NULL DEFAULT 0,
     [TreeID_CostSale] bigint NULL DEFAULT 0,
+    [TreeID_Customer] bigint NULL DEFAULT 0,
+    [TreeID_Customer2] bigint NULL DEFAULT 0,
+    [TreeID_DriverNisba] bigint NULL DEFAULT 0,
     [TreeID_FatoraTree] bigint NULL DEFAULT 0,
     [TreeID_FatoraTree2] bigint NULL DEFAULT 0,
+    [TreeID_FatoraTreeMasrof] bigint NULL DEFAULT 0,
     [TreeID_MandobMasrof] bigint NULL DEFAULT 0,
     [TreeID_MardodPay] bigint NULL DEFAULT 0,
     [TreeID_MardodShra] bigint NULL DEFAULT 0,
+    [TreeID_NaqabaNisba] bigint NULL DEFAULT 0,
     [TreeID_Supplier] bigint NULL DEFAULT 0,
+    [TreeID_Supplier2] bigint NULL DEFAULT 0,
     [TreeID_TotalPay] bigint NULL DEFAULT 0,
     [TreeID_TotalShra] bigint NULL DEFAULT 0,
     [UserName] nvarchar(250) NULL,
     [UserNo] bigint NULL DEFAULT 0,
+    [WelvezoHajezType] bigint NULL DEFAULT 0,
     [Yearly] nvarchar(250) NULL,
     [YearNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblSheet', N'AllowFatoraItemGroupSheet') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [AllowFatoraItemGroupSheet] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'BillingPolicy') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [BillingPolicy] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'BillingPolicy') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [BillingPolicy] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'BranchID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'CardKhazenaID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [CardKhazenaID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'ChEsalSarfDriver') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ChEsalSarfDriver] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'ChFatoraBarcode') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ChFatoraBarcode] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'ChFatoraLiveEnter') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ChFatoraLiveEnter] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'Del') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [DeleteUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'DocumentSing') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [DocumentSing] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'EditDate') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'EditTime') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'EditUser') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'EsalCurrID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalCurrID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'EsalHajezCurrID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalHajezCurrID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'EsalHajezPrintCopy') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalHajezPrintCopy] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'EsalHajezTreeCostID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalHajezTreeCostID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'EsalHajezTreeID_da') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalHajezTreeID_da] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'EsalHajezTreeID_da2') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalHajezTreeID_da2] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'EsalHajezTreeID_ma') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalHajezTreeID_ma] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'EsalHajezTreeID_ma2') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalHajezTreeID_ma2] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'EsalTreeCostID_da') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalTreeCostID_da] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'EsalTreeCostID_ma') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalTreeCostID_ma] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'EsalTreeID_da') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalTreeID_da] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'EsalTreeID_da2') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalTreeID_da2] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'EsalTreeID_ma') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalTreeID_ma] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'EsalTreeID_ma2') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalTreeID_ma2] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'Fatora_Hajez') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Fatora_Hajez] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSheet', N'Fatora_Hotel') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Fatora_Hotel] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSheet', N'Fatora_Masrof') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Fatora_Masrof] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSheet', N'Fatora_Resturant') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Fatora_Resturant] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'Fatora_DeviceFix') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Fatora_DeviceFix] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'Fatora_Hajez') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Fatora_Hajez] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'Fatora_Hotel') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Fatora_Hotel] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'Fatora_Masrof') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Fatora_Masrof] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'Fatora_POS') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Fatora_POS] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'Fatora_Resturant') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Fatora_Resturant] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'FatoraAddSarNisba') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraAddSarNisba] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'FatoraBottomNote') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraBottomNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraCurrID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraCurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraEntajStoreID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraEntajStoreID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'FatoraMandobSarNisba') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraMandobSarNisba] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'FatoraNaqdyAjel') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraNaqdyAjel] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraSarType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraSarType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraStoreID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraStoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraTreeCostID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraTreeCostID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'FatoraTreeID_Mandob') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraTreeID_Mandob] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'HideFatoraDetails') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [HideFatoraDetails] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'ID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'IsMainBranch') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [IsMainBranch] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'IsQaidFirst') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [IsQaidFirst] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'KhazenaID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [KhazenaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'LoanTo') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [LoanTo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'LoanUtc') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [LoanUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'NewAfterSave') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NewAfterSave] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'NextNumber') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NextNumber] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'NumberPadding') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberPadding] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'NumberPrefix') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberPrefix] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'NumberYear') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberYear] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'NumberYearly') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberYearly] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'NumberYearly') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberYearly] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'OpeningBank') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OpeningBank] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'OpeningCash') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OpeningCash] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'OrderWorkflow') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OrderWorkflow] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'OrderWorkflow') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OrderWorkflow] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'Padding') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Padding] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'PaperType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PaperType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'PrintAfterSave') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintAfterSave] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'PrintFatoraDirect') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintFatoraDirect] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'PrintFatoraTaslem') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintFatoraTaslem] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'QaidBottomNote') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [QaidBottomNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'QaidCurrID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [QaidCurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'QaidDocumentSing') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [QaidDocumentSing] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'QaidSheetID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [QaidSheetID] bigint NULL DEFAULT 0
@@ -5681,28 +5773,42 @@ IF COL_LENGTH(N'dbo.TblSheet', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblSheet]
 IF COL_LENGTH(N'dbo.TblSheet', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'SheetName') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [SheetName] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'SheetOrderWorkflow') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [SheetOrderWorkflow] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'ShiftID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShiftID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'ShowAlbaad') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShowAlbaad] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'ShowMaxUnityKmia') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShowMaxUnityKmia] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'ShowSadadForm') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShowSadadForm] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'SkipCheackItemMelsavel') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [SkipCheackItemMelsavel] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'SkipSetItemOrHesabMelsavel') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [SkipSetItemOrHesabMelsavel] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'StopAutoSelectUnity') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [StopAutoSelectUnity] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'StopFatoraCostSale') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [StopFatoraCostSale] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'StopFatoraHaraka') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [StopFatoraHaraka] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'StopFatoraQaid') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [StopFatoraQaid] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'StopUserHistory') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [StopUserHistory] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TblNoName') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TblNoName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_AjezFaiedStore') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_AjezFaiedStore] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_AlKhasmAlMasmoh') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_AlKhasmAlMasmoh] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_AlKhasmAlMoktasab') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_AlKhasmAlMoktasab] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_AlKhasmAlMoktasab1') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_AlKhasmAlMoktasab1] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_BaladyNisba') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_BaladyNisba] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_CostSale') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_CostSale] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_Customer') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_Customer] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_Customer2') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_Customer2] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_DriverNisba') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_DriverNisba] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_FatoraTree') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_FatoraTree] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_FatoraTree2') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_FatoraTree2] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_FatoraTreeMasrof') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_FatoraTreeMasrof] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_MandobMasrof') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_MandobMasrof] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_MardodPay') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_MardodPay] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_MardodShra') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_MardodShra] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_NaqabaNisba') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_NaqabaNisba] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_Supplier') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_Supplier] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_Supplier2') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_Supplier2] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_TotalPay') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_TotalPay] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_TotalShra') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_TotalShra] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'UserName') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [UserName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'UserNo') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [UserNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'WelvezoHajezType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [WelvezoHajezType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'Yearly') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Yearly] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'YearNo') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [YearNo] bigint NULL DEFAULT 0
 
@@ -5841,11 +5947,11 @@ IF COL_LENGTH(N'dbo.TblSilaBranchSeedLink', N'SeedId') IS NULL ALTER TABLE [dbo]
 IF OBJECT_ID(N'dbo.TblSlahiaDate', N'U') IS NULL CREATE TABLE [dbo].[TblSlahiaDate] (
     [ItemID] bigint NULL DEFAULT 0,
     [SlahiaDate] date NULL,
-    [SlahiaMelsavel] nvarchar(250) NULL,
+    [SlahiaMelsavel] decimal(18,3) NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblSlahiaDate', N'ItemID') IS NULL ALTER TABLE [dbo].[TblSlahiaDate] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSlahiaDate', N'SlahiaDate') IS NULL ALTER TABLE [dbo].[TblSlahiaDate] ADD [SlahiaDate] date NULL
-IF COL_LENGTH(N'dbo.TblSlahiaDate', N'SlahiaMelsavel') IS NULL ALTER TABLE [dbo].[TblSlahiaDate] ADD [SlahiaMelsavel] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSlahiaDate', N'SlahiaMelsavel') IS NULL ALTER TABLE [dbo].[TblSlahiaDate] ADD [SlahiaMelsavel] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSlahiaDate', N'StoreID') IS NULL ALTER TABLE [dbo].[TblSlahiaDate] ADD [StoreID] bigint NULL DEFAULT 0
 
 --[TblStore]
@@ -5867,10 +5973,10 @@ IF OBJECT_ID(N'dbo.TblStoreItem', N'U') IS NULL CREATE TABLE [dbo].[TblStoreItem
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ItemID] bigint NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0,
-    [StoreMelsavel] nvarchar(250) NULL)
+    [StoreMelsavel] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblStoreItem', N'ItemID') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreItem', N'StoreID') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [StoreID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblStoreItem', N'StoreMelsavel') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [StoreMelsavel] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblStoreItem', N'StoreMelsavel') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [StoreMelsavel] decimal(18,3) NULL DEFAULT 0
 
 --[TblStoreOrderNotice]
 IF OBJECT_ID(N'dbo.TblStoreOrderNotice', N'U') IS NULL CREATE TABLE [dbo].[TblStoreOrderNotice] (
@@ -6017,20 +6123,20 @@ IF OBJECT_ID(N'dbo.TblTarkeba', N'U') IS NULL CREATE TABLE [dbo].[TblTarkeba] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [EnterKmia] nvarchar(250) NULL,
     [ItemID] bigint NULL DEFAULT 0,
-    [ItemKmia] nvarchar(250) NULL,
+    [ItemKmia] decimal(18,3) NULL DEFAULT 0,
     [ItemType] bigint NULL DEFAULT 0,
-    [Kmia] nvarchar(250) NULL,
+    [Kmia] decimal(18,3) NULL DEFAULT 0,
     [MontajID] bigint NULL DEFAULT 0,
-    [MontajKmia] nvarchar(250) NULL,
+    [MontajKmia] decimal(18,3) NULL DEFAULT 0,
     [MontajUnitID] bigint NULL DEFAULT 0,
     [UnitID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblTarkeba', N'EnterKmia') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [EnterKmia] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTarkeba', N'ItemID') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [ItemID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTarkeba', N'ItemKmia') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [ItemKmia] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTarkeba', N'ItemKmia') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [ItemKmia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTarkeba', N'ItemType') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [ItemType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTarkeba', N'Kmia') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [Kmia] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTarkeba', N'Kmia') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [Kmia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTarkeba', N'MontajID') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [MontajID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTarkeba', N'MontajKmia') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [MontajKmia] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTarkeba', N'MontajKmia') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [MontajKmia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTarkeba', N'MontajUnitID') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [MontajUnitID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTarkeba', N'UnitID') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [UnitID] bigint NULL DEFAULT 0
 
@@ -6267,10 +6373,11 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [MobileNo] nvarchar(250) NULL,
     [ParentID] bigint NULL DEFAULT 0,
     [RealCheckOutDate] datetime NULL,
-    [RoomStatus] nvarchar(250) NULL,
+    [RoomStatus] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time NULL,
     [SaveUser] bigint NULL DEFAULT 0,
+    [ShiftSettlementTreeID] bigint NULL DEFAULT 0,
     [TreeAddress] nvarchar(max) NULL,
     [TreeCity] nvarchar(250) NULL,
     [TreeCostID] bigint NULL DEFAULT 0,
@@ -6282,7 +6389,7 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [TreeIdType] bigint NULL DEFAULT 0,
     [TreeLevel] bigint NULL DEFAULT 0,
     [TreeLocation] nvarchar(250) NULL,
-    [TreeMelsavel] nvarchar(250) NULL,
+    [TreeMelsavel] decimal(18,3) NULL DEFAULT 0,
     [TreeName] nvarchar(250) NULL,
     [TreeNat] nvarchar(250) NULL,
     [TreeNote] nvarchar(max) NULL,
@@ -6337,10 +6444,11 @@ IF COL_LENGTH(N'dbo.TblTree', N'MelsavelFirstMa') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblTree', N'MobileNo') IS NULL ALTER TABLE [dbo].[TblTree] ADD [MobileNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'ParentID') IS NULL ALTER TABLE [dbo].[TblTree] ADD [ParentID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'RealCheckOutDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [RealCheckOutDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblTree', N'RoomStatus') IS NULL ALTER TABLE [dbo].[TblTree] ADD [RoomStatus] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTree', N'RoomStatus') IS NULL ALTER TABLE [dbo].[TblTree] ADD [RoomStatus] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblTree', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblTree] ADD [SaveTime] time NULL
 IF COL_LENGTH(N'dbo.TblTree', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblTree] ADD [SaveUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTree', N'ShiftSettlementTreeID') IS NULL ALTER TABLE [dbo].[TblTree] ADD [ShiftSettlementTreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'TreeAddress') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeAddress] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeCity') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeCity] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeCostID') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeCostID] bigint NULL DEFAULT 0
@@ -6352,7 +6460,7 @@ IF COL_LENGTH(N'dbo.TblTree', N'TreeIdNumber') IS NULL ALTER TABLE [dbo].[TblTre
 IF COL_LENGTH(N'dbo.TblTree', N'TreeIdType') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeIdType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'TreeLevel') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeLevel] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'TreeLocation') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeLocation] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTree', N'TreeMelsavel') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeMelsavel] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTree', N'TreeMelsavel') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeMelsavel] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'TreeName') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeNat') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeNat] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeNote') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeNote] nvarchar(max) NULL
@@ -6372,13 +6480,13 @@ IF OBJECT_ID(N'dbo.TblTreeCost', N'U') IS NULL CREATE TABLE [dbo].[TblTreeCost] 
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [TreeCostName] nvarchar(max) NULL,
-    [TreeCostNo] decimal(18,3) NULL DEFAULT 0,
+    [TreeCostNo] nvarchar(250) NULL,
     [TreeGroup] nvarchar(250) NULL,
     [TreeID] bigint NULL DEFAULT 0,
     [TreeLevel] bigint NULL DEFAULT 0,
     [TreeName] nvarchar(250) NULL,
     [TreeNote] nvarchar(max) NULL,
-    [TreeNum] bigint NULL DEFAULT 0,
+    [TreeNum] nvarchar(250) NULL,
     [TreeNumDoted] nvarchar(250) NULL,
     [TreeParentID] bigint NULL DEFAULT 0,
     [TreeType] bigint NULL DEFAULT 0)
@@ -6389,13 +6497,13 @@ IF COL_LENGTH(N'dbo.TblTreeCost', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblTre
 IF COL_LENGTH(N'dbo.TblTreeCost', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeCostName') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeCostName] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeCostNo') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeCostNo] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeCostNo') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeCostNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeGroup') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeGroup] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeID') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeLevel') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeLevel] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeName') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeNote') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeNote] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeNum') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeNum] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeNum') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeNum] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeNumDoted') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeNumDoted] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeParentID') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeParentID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeType') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeType] bigint NULL DEFAULT 0
@@ -6405,12 +6513,12 @@ IF OBJECT_ID(N'dbo.TblTreeMelsavel', N'U') IS NULL CREATE TABLE [dbo].[TblTreeMe
     [AvgCurrSarf] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
-    [TreeCurrMelsavel] nvarchar(250) NULL,
+    [TreeCurrMelsavel] decimal(18,3) NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblTreeMelsavel', N'AvgCurrSarf') IS NULL ALTER TABLE [dbo].[TblTreeMelsavel] ADD [AvgCurrSarf] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeMelsavel', N'CurrID') IS NULL ALTER TABLE [dbo].[TblTreeMelsavel] ADD [CurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeMelsavel', N'TreeCostID') IS NULL ALTER TABLE [dbo].[TblTreeMelsavel] ADD [TreeCostID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTreeMelsavel', N'TreeCurrMelsavel') IS NULL ALTER TABLE [dbo].[TblTreeMelsavel] ADD [TreeCurrMelsavel] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTreeMelsavel', N'TreeCurrMelsavel') IS NULL ALTER TABLE [dbo].[TblTreeMelsavel] ADD [TreeCurrMelsavel] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeMelsavel', N'TreeID') IS NULL ALTER TABLE [dbo].[TblTreeMelsavel] ADD [TreeID] bigint NULL DEFAULT 0
 
 --[TblTreeStatic]
@@ -6508,17 +6616,17 @@ IF COL_LENGTH(N'dbo.TblTreeStatic', N'TreeID_TotalShra') IS NULL ALTER TABLE [db
 --[TblUnity]
 IF OBJECT_ID(N'dbo.TblUnity', N'U') IS NULL CREATE TABLE [dbo].[TblUnity] (
     [UnitID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [DocumentDateTaslem] nvarchar(250) NULL,
+    [DocumentDateTaslem] datetime NULL,
     [EstehqaqDate] datetime NULL,
     [ItemID] bigint NULL DEFAULT 0,
-    [UnitDefult] bigint NULL DEFAULT 0,
+    [UnitDefult] decimal(18,3) NULL DEFAULT 0,
     [UnitKmia] decimal(18,3) NULL DEFAULT 0,
     [UnitName] nvarchar(max) NULL,
     [UnitSar] decimal(18,3) NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblUnity', N'DocumentDateTaslem') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [DocumentDateTaslem] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblUnity', N'DocumentDateTaslem') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [DocumentDateTaslem] datetime NULL
 IF COL_LENGTH(N'dbo.TblUnity', N'EstehqaqDate') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [EstehqaqDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblUnity', N'ItemID') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [ItemID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblUnity', N'UnitDefult') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitDefult] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblUnity', N'UnitDefult') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitDefult] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'UnitKmia') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitKmia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'UnitName') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitName] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblUnity', N'UnitSar') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitSar] decimal(18,3) NULL DEFAULT 0
@@ -6788,7 +6896,7 @@ IF COL_LENGTH(N'dbo.TblVelratoInvoiceAdmission', N'InvoiceNumber') IS NULL ALTER
 --[TblVelratoServiceJob]
 IF OBJECT_ID(N'dbo.TblVelratoServiceJob', N'U') IS NULL CREATE TABLE [dbo].[TblVelratoServiceJob] (
     [JobID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Attempts] nvarchar(250) NULL,
+    [Attempts] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DurationMs] nvarchar(250) NULL,
     [EditDate] date NULL,
@@ -6815,7 +6923,7 @@ IF OBJECT_ID(N'dbo.TblVelratoServiceJob', N'U') IS NULL CREATE TABLE [dbo].[TblV
     [ScopeKey] nvarchar(250) NULL,
     [StartedUtc] datetime NULL,
     [State] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'Attempts') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [Attempts] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'Attempts') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [Attempts] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'Del') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'DurationMs') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [DurationMs] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'EditDate') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [EditDate] date NULL
@@ -6902,17 +7010,27 @@ IF OBJECT_ID(N'dbo.TblWelvezoDriver', N'U') IS NULL CREATE TABLE [dbo].[TblWelve
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
+    [DriverCar2No] bigint NULL DEFAULT 0,
+    [DriverCarNo] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [HideWelvezoDriver] bit NULL DEFAULT 0,
+    [WelvezoDriverAlwasf] nvarchar(max) NULL,
     [WelvezoDriverName] nvarchar(250) NULL,
-    [WelvezoDriverNo] bigint NULL DEFAULT 0)
+    [WelvezoDriverNo] bigint NULL DEFAULT 0,
+    [WelvezoDriverTreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'Del') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [DeleteUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'DriverCar2No') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [DriverCar2No] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'DriverCarNo') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [DriverCarNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'EditDate') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'EditUser') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'HideWelvezoDriver') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [HideWelvezoDriver] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'WelvezoDriverAlwasf') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [WelvezoDriverAlwasf] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'WelvezoDriverName') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [WelvezoDriverName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'WelvezoDriverNo') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [WelvezoDriverNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'WelvezoDriverTreeID') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [WelvezoDriverTreeID] bigint NULL DEFAULT 0
 
 --[TblWelvezoNaqlCity]
 IF OBJECT_ID(N'dbo.TblWelvezoNaqlCity', N'U') IS NULL CREATE TABLE [dbo].[TblWelvezoNaqlCity] (
@@ -6928,15 +7046,25 @@ IF OBJECT_ID(N'dbo.TblWelvezoNaqlList', N'U') IS NULL CREATE TABLE [dbo].[TblWel
     [DeleteUser] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [WelvezoHajezKmia] nvarchar(250) NULL,
     [WelvezoHajezType] bigint NULL DEFAULT 0,
-    [WelvezoNaqlListName] nvarchar(250) NULL)
+    [WelvezoNaqlCityID] bigint NULL DEFAULT 0,
+    [WelvezoNaqlListAlwasf] nvarchar(max) NULL,
+    [WelvezoNaqlListName] nvarchar(250) NULL,
+    [WelvezoNaqlListNo] bigint NULL DEFAULT 0,
+    [WelvezoNaqlQema] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'Del') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [DeleteUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'EditDate') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'EditUser') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoHajezKmia') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoHajezKmia] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoHajezType') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoHajezType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlCityID') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlCityID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlListAlwasf') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlListAlwasf] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlListName') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlListName] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlListNo') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlListNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlQema') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlQema] nvarchar(250) NULL
 
 --[TblWelvezoNaqlListPrice]
 IF OBJECT_ID(N'dbo.TblWelvezoNaqlListPrice', N'U') IS NULL CREATE TABLE [dbo].[TblWelvezoNaqlListPrice] (
@@ -7113,7 +7241,7 @@ IF OBJECT_ID(N'dbo.TblWhatsAppOutbox', N'U') IS NULL CREATE TABLE [dbo].[TblWhat
     [JobLeaseExpiresAtUtc] datetime NULL,
     [JobLeaseOwner] nvarchar(250) NULL,
     [JobLeaseToken] nvarchar(250) NULL,
-    [JobStatus] nvarchar(250) NULL,
+    [JobStatus] decimal(18,3) NULL DEFAULT 0,
     [MessageKind] bigint NULL DEFAULT 0,
     [MessageText] nvarchar(max) NULL,
     [NextAttemptAtUtc] datetime NULL,
@@ -7143,7 +7271,7 @@ IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'IsPaused') IS NULL ALTER TABLE [dbo].[
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'JobLeaseExpiresAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [JobLeaseExpiresAtUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'JobLeaseOwner') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [JobLeaseOwner] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'JobLeaseToken') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [JobLeaseToken] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'JobStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [JobStatus] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'JobStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [JobStatus] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'MessageKind') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [MessageKind] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'MessageText') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [MessageText] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'NextAttemptAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [NextAttemptAtUtc] datetime NULL
@@ -7997,7 +8125,7 @@ GROUP BY t.TreeID, t.TreeParentID, t.TreeNum, t.TreeNumDoted, t.TreeName, t.Tree
 
 --[ViewFatora]
 IF OBJECT_ID(N'dbo.ViewFatora', N'V') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewFatora] AS
-SELECT f.FatoraID, f.DocumentType, f.DocumentNo, f.DocumentDate, f.SheetID, f.TreeID, t.TreeName, f.StoreID, f.CurrID, f.BranchID,
+SELECT f.FatoraID, f.DocumentType, f.DocumentNo, f.DocumentDate, f.TreeID, t.TreeName, f.StoreID, f.CurrID, f.BranchID,
     f.TreeCostID, f.FatoraTotal, f.FatoraAlkhasm, f.FatoraAlsafy, f.FatoraAlmadfo, f.FatoraAlbaqy, f.Del, f.DocumentWait, f.SaveUser,
     h.IDNumber AS LineID, h.ItemID, ISNULL(h.ItemName, i.ItemName) AS ItemName, h.UnitID, h.Kmia AS Quantity, h.Sar AS Price,
     ISNULL(h.Kmia, 0) * ISNULL(h.Sar, 0) AS Total
@@ -8024,10 +8152,11 @@ WHERE c.AncestorLevel = 2')
 --[vw_AdmissionNo]
 IF OBJECT_ID(N'dbo.vw_AdmissionNo', N'V') IS NULL EXEC(N'CREATE VIEW [dbo].[vw_AdmissionNo] AS
 SELECT e.EnterNo, e.SickNo, s.SickName, s.TreeID,
-    ISNULL((SELECT CONVERT(nvarchar(20), t.TreeNum) + N''-'' + t.TreeName FROM dbo.TblTree t WHERE t.TreeID = s.TreeID), N'''') AS TreeNameText,
+    ISNULL(CONVERT(nvarchar(20), t.TreeNum) + N''-'' + t.TreeName, N'''') AS TreeNameText,
     e.EnterDate, e.EiadaNo, e.DocNo
 FROM dbo.TblEwa e
 JOIN dbo.TblSick s ON s.SickNo = e.SickNo
+LEFT JOIN dbo.TblTree t ON t.TreeID = s.TreeID
 WHERE ISNULL(e.Del, 0) <> 1')
 
 --[sp_GetWaitUsingDrugsByAdmissionNo]
