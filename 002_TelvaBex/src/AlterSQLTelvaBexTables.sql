@@ -547,7 +547,7 @@ IF OBJECT_ID(N'dbo.TblCrmDocument', N'U') IS NULL CREATE TABLE [dbo].[TblCrmDocu
     [DocumentId] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
     [EntityId] bigint NULL DEFAULT 0,
-    [EntityKind] bigint NULL DEFAULT 0,
+    [EntityKind] nvarchar(250) NULL,
     [PartyId] bigint NULL DEFAULT 0,
     [PeriodLabel] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblCrmDocument', N'Available') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [Available] nvarchar(250) NULL
@@ -556,7 +556,7 @@ IF COL_LENGTH(N'dbo.TblCrmDocument', N'DatabaseName') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblCrmDocument', N'DocumentId') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [DocumentId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmDocument', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmDocument', N'EntityId') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [EntityId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'EntityKind') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [EntityKind] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCrmDocument', N'EntityKind') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [EntityKind] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCrmDocument', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [PartyId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmDocument', N'PeriodLabel') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [PeriodLabel] nvarchar(250) NULL
 
@@ -565,14 +565,14 @@ IF OBJECT_ID(N'dbo.TblCrmEvent', N'U') IS NULL CREATE TABLE [dbo].[TblCrmEvent] 
     [Action] char(1) NULL,
     [Details] nvarchar(max) NULL,
     [EntityId] bigint NULL DEFAULT 0,
-    [EntityKind] bigint NULL DEFAULT 0,
+    [EntityKind] nvarchar(250) NULL,
     [OccurredUtc] datetime NULL,
     [PartyId] bigint NULL DEFAULT 0,
     [UserNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblCrmEvent', N'Action') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [Action] char(1) NULL
 IF COL_LENGTH(N'dbo.TblCrmEvent', N'Details') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [Details] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblCrmEvent', N'EntityId') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [EntityId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'EntityKind') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [EntityKind] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCrmEvent', N'EntityKind') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [EntityKind] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCrmEvent', N'OccurredUtc') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [OccurredUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblCrmEvent', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [PartyId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmEvent', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [UserNo] bigint NULL DEFAULT 0
@@ -581,9 +581,9 @@ IF COL_LENGTH(N'dbo.TblCrmEvent', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmEv
 IF OBJECT_ID(N'dbo.TblCrmField', N'U') IS NULL CREATE TABLE [dbo].[TblCrmField] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Archived] nvarchar(250) NULL,
-    [EntityKind] bigint NULL DEFAULT 0)
+    [EntityKind] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblCrmField', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmField] ADD [Archived] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmField', N'EntityKind') IS NULL ALTER TABLE [dbo].[TblCrmField] ADD [EntityKind] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCrmField', N'EntityKind') IS NULL ALTER TABLE [dbo].[TblCrmField] ADD [EntityKind] nvarchar(250) NULL
 
 --[TblCrmFieldValue]
 IF OBJECT_ID(N'dbo.TblCrmFieldValue', N'U') IS NULL CREATE TABLE [dbo].[TblCrmFieldValue] (
@@ -599,13 +599,13 @@ IF OBJECT_ID(N'dbo.TblCrmLookup', N'U') IS NULL CREATE TABLE [dbo].[TblCrmLookup
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Archived] nvarchar(250) NULL,
     [ColorKey] nvarchar(250) NULL,
-    [Kind] bigint NULL DEFAULT 0,
+    [Kind] nvarchar(250) NULL,
     [Name] nvarchar(250) NULL,
     [RowVersion] rowversion NOT NULL,
     [SortOrder] int NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblCrmLookup', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [Archived] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCrmLookup', N'ColorKey') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [ColorKey] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmLookup', N'Kind') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [Kind] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCrmLookup', N'Kind') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [Kind] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCrmLookup', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCrmLookup', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [RowVersion] rowversion NOT NULL
 IF COL_LENGTH(N'dbo.TblCrmLookup', N'SortOrder') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [SortOrder] int NULL DEFAULT 0
@@ -615,7 +615,7 @@ IF OBJECT_ID(N'dbo.TblCrmMessage', N'U') IS NULL CREATE TABLE [dbo].[TblCrmMessa
     [ContactId] bigint NULL DEFAULT 0,
     [CreatedUtc] datetime2 NULL,
     [EntityId] bigint NULL DEFAULT 0,
-    [EntityKind] bigint NULL DEFAULT 0,
+    [EntityKind] nvarchar(250) NULL,
     [PartyId] bigint NULL DEFAULT 0,
     [Recipient] nvarchar(40) NULL,
     [RequestId] uniqueidentifier NULL,
@@ -623,7 +623,7 @@ IF OBJECT_ID(N'dbo.TblCrmMessage', N'U') IS NULL CREATE TABLE [dbo].[TblCrmMessa
 IF COL_LENGTH(N'dbo.TblCrmMessage', N'ContactId') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [ContactId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmMessage', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [CreatedUtc] datetime2 NULL
 IF COL_LENGTH(N'dbo.TblCrmMessage', N'EntityId') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [EntityId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'EntityKind') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [EntityKind] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCrmMessage', N'EntityKind') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [EntityKind] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCrmMessage', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [PartyId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmMessage', N'Recipient') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [Recipient] nvarchar(40) NULL
 IF COL_LENGTH(N'dbo.TblCrmMessage', N'RequestId') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [RequestId] uniqueidentifier NULL
@@ -665,12 +665,12 @@ IF COL_LENGTH(N'dbo.TblCrmParty', N'TreeID') IS NULL ALTER TABLE [dbo].[TblCrmPa
 
 --[TblCrmPreference]
 IF OBJECT_ID(N'dbo.TblCrmPreference', N'U') IS NULL CREATE TABLE [dbo].[TblCrmPreference] (
-    [Kind] bigint NULL DEFAULT 0,
+    [Kind] nvarchar(250) NULL,
     [Name] nvarchar(250) NULL,
     [RowVersion] rowversion NOT NULL,
     [UserNo] bigint NULL DEFAULT 0,
     [Value] decimal(18,3) NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmPreference', N'Kind') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [Kind] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCrmPreference', N'Kind') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [Kind] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCrmPreference', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCrmPreference', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [RowVersion] rowversion NOT NULL
 IF COL_LENGTH(N'dbo.TblCrmPreference', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [UserNo] bigint NULL DEFAULT 0
@@ -887,7 +887,7 @@ IF OBJECT_ID(N'dbo.TblDoctorEncounter', N'U') IS NULL CREATE TABLE [dbo].[TblDoc
     [EiadaTypeNo] bigint NULL DEFAULT 0,
     [EncounterDate] datetime NULL,
     [EncounterTime] datetime NULL,
-    [EncounterType] bigint NULL DEFAULT 0,
+    [EncounterType] nvarchar(250) NULL,
     [EnterNo] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [FollowUpDate] datetime NULL,
@@ -924,7 +924,7 @@ IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EiadaNo') IS NULL ALTER TABLE [dbo].[
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EiadaTypeNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EiadaTypeNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EncounterDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EncounterDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EncounterTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EncounterTime] datetime NULL
-IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EncounterType') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EncounterType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EncounterType') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EncounterType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EnterNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EnterNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'FollowUpDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [FollowUpDate] datetime NULL
@@ -2358,9 +2358,9 @@ IF COL_LENGTH(N'dbo.TblItemGift', N'ItemKmiaToGift') IS NULL ALTER TABLE [dbo].[
 
 --[TblItemImportLedger]
 IF OBJECT_ID(N'dbo.TblItemImportLedger', N'U') IS NULL CREATE TABLE [dbo].[TblItemImportLedger] (
-    [EntityType] bigint NULL DEFAULT 0,
+    [EntityType] nvarchar(250) NULL,
     [ImportBatchKey] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblItemImportLedger', N'EntityType') IS NULL ALTER TABLE [dbo].[TblItemImportLedger] ADD [EntityType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItemImportLedger', N'EntityType') IS NULL ALTER TABLE [dbo].[TblItemImportLedger] ADD [EntityType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItemImportLedger', N'ImportBatchKey') IS NULL ALTER TABLE [dbo].[TblItemImportLedger] ADD [ImportBatchKey] nvarchar(250) NULL
 
 --[TblItemShortcutButton]
@@ -2477,7 +2477,7 @@ IF OBJECT_ID(N'dbo.TblKhedma', N'U') IS NULL CREATE TABLE [dbo].[TblKhedma] (
     [VisitDon] decimal(18,3) NULL DEFAULT 0,
     [VisitFatra] nvarchar(250) NULL,
     [VisitNo] bigint NULL DEFAULT 0,
-    [VisitType] bigint NULL DEFAULT 0)
+    [VisitType] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblKhedma', N'Advice') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Advice] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'Alkhasm') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Alkhasm] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'Alsafy') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Alsafy] decimal(18,3) NULL DEFAULT 0
@@ -2521,7 +2521,7 @@ IF COL_LENGTH(N'dbo.TblKhedma', N'UserName') IS NULL ALTER TABLE [dbo].[TblKhedm
 IF COL_LENGTH(N'dbo.TblKhedma', N'VisitDon') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [VisitDon] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'VisitFatra') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [VisitFatra] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'VisitNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [VisitNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblKhedma', N'VisitType') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [VisitType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblKhedma', N'VisitType') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [VisitType] nvarchar(250) NULL
 
 --[TblLabAssayProfile]
 IF OBJECT_ID(N'dbo.TblLabAssayProfile', N'U') IS NULL CREATE TABLE [dbo].[TblLabAssayProfile] (
@@ -3122,7 +3122,7 @@ IF OBJECT_ID(N'dbo.TblLabResultValue', N'U') IS NULL CREATE TABLE [dbo].[TblLabR
     [DisplayOrder] int NULL DEFAULT 0,
     [ExpectedText] nvarchar(max) NULL,
     [FieldKey] nvarchar(250) NULL,
-    [FieldKind] bigint NULL DEFAULT 0,
+    [FieldKind] nvarchar(250) NULL,
     [FieldLabel] nvarchar(250) NULL,
     [Filled] nvarchar(250) NULL,
     [GroupName] nvarchar(250) NULL,
@@ -3149,7 +3149,7 @@ IF COL_LENGTH(N'dbo.TblLabResultValue', N'Del') IS NULL ALTER TABLE [dbo].[TblLa
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'DisplayOrder') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [DisplayOrder] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'ExpectedText') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [ExpectedText] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'FieldKey') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [FieldKey] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblLabResultValue', N'FieldKind') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [FieldKind] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabResultValue', N'FieldKind') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [FieldKind] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'FieldLabel') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [FieldLabel] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'Filled') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [Filled] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'GroupName') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [GroupName] nvarchar(250) NULL
@@ -4427,7 +4427,7 @@ IF OBJECT_ID(N'dbo.TblPartyLink', N'U') IS NULL CREATE TABLE [dbo].[TblPartyLink
     [EditUser] bigint NULL DEFAULT 0,
     [IsCurrent] bit NULL DEFAULT 0,
     [PartyID] bigint NULL DEFAULT 0,
-    [PartyType] bigint NULL DEFAULT 0,
+    [PartyType] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -4442,7 +4442,7 @@ IF COL_LENGTH(N'dbo.TblPartyLink', N'EditTime') IS NULL ALTER TABLE [dbo].[TblPa
 IF COL_LENGTH(N'dbo.TblPartyLink', N'EditUser') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPartyLink', N'IsCurrent') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [IsCurrent] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPartyLink', N'PartyID') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [PartyID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblPartyLink', N'PartyType') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [PartyType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPartyLink', N'PartyType') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [PartyType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPartyLink', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblPartyLink', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblPartyLink', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -5831,7 +5831,7 @@ IF OBJECT_ID(N'dbo.TblSick', N'U') IS NULL CREATE TABLE [dbo].[TblSick] (
     [AgeMonths] nvarchar(250) NULL,
     [BirthDate] datetime NULL,
     [BloodGroup] nvarchar(250) NULL,
-    [CardType] bigint NULL DEFAULT 0,
+    [CardType] nvarchar(250) NULL,
     [ChCompany] bit NULL DEFAULT 0,
     [ChPrivate] bit NULL DEFAULT 0,
     [ComNo] bigint NULL DEFAULT 0,
@@ -5861,7 +5861,7 @@ IF OBJECT_ID(N'dbo.TblSick', N'U') IS NULL CREATE TABLE [dbo].[TblSick] (
 IF COL_LENGTH(N'dbo.TblSick', N'AgeMonths') IS NULL ALTER TABLE [dbo].[TblSick] ADD [AgeMonths] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSick', N'BirthDate') IS NULL ALTER TABLE [dbo].[TblSick] ADD [BirthDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblSick', N'BloodGroup') IS NULL ALTER TABLE [dbo].[TblSick] ADD [BloodGroup] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSick', N'CardType') IS NULL ALTER TABLE [dbo].[TblSick] ADD [CardType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSick', N'CardType') IS NULL ALTER TABLE [dbo].[TblSick] ADD [CardType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSick', N'ChCompany') IS NULL ALTER TABLE [dbo].[TblSick] ADD [ChCompany] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSick', N'ChPrivate') IS NULL ALTER TABLE [dbo].[TblSick] ADD [ChPrivate] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSick', N'ComNo') IS NULL ALTER TABLE [dbo].[TblSick] ADD [ComNo] bigint NULL DEFAULT 0
@@ -6016,7 +6016,7 @@ IF OBJECT_ID(N'dbo.TblSubLedgerControl', N'U') IS NULL CREATE TABLE [dbo].[TblSu
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
-    [PartyType] bigint NULL DEFAULT 0,
+    [PartyType] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -6030,7 +6030,7 @@ IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'EditDate') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'EditTime') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'EditUser') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'Note') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [Note] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'PartyType') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [PartyType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'PartyType') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [PartyType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -6489,7 +6489,7 @@ IF OBJECT_ID(N'dbo.TblTreeCost', N'U') IS NULL CREATE TABLE [dbo].[TblTreeCost] 
     [TreeNum] nvarchar(250) NULL,
     [TreeNumDoted] nvarchar(250) NULL,
     [TreeParentID] bigint NULL DEFAULT 0,
-    [TreeType] bigint NULL DEFAULT 0)
+    [TreeType] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblTreeCost', N'Del') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeCost', N'HideTreeCost') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [HideTreeCost] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeCost', N'MobileNo') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [MobileNo] nvarchar(250) NULL
@@ -6506,7 +6506,7 @@ IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeNote') IS NULL ALTER TABLE [dbo].[TblTre
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeNum') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeNum] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeNumDoted') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeNumDoted] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeParentID') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeParentID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeType') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeType') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeType] nvarchar(250) NULL
 
 --[TblTreeMelsavel]
 IF OBJECT_ID(N'dbo.TblTreeMelsavel', N'U') IS NULL CREATE TABLE [dbo].[TblTreeMelsavel] (
@@ -6903,7 +6903,7 @@ IF OBJECT_ID(N'dbo.TblVelratoServiceJob', N'U') IS NULL CREATE TABLE [dbo].[TblV
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [FinishedUtc] datetime NULL,
-    [Kind] bigint NULL DEFAULT 0,
+    [Kind] nvarchar(250) NULL,
     [LeaseOwner] nvarchar(250) NULL,
     [LeaseToken] nvarchar(250) NULL,
     [LeaseUntilUtc] datetime NULL,
@@ -6930,7 +6930,7 @@ IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'EditDate') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'EditTime') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'EditUser') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'FinishedUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [FinishedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'Kind') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [Kind] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'Kind') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [Kind] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'LeaseOwner') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [LeaseOwner] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'LeaseToken') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [LeaseToken] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'LeaseUntilUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [LeaseUntilUtc] datetime NULL
@@ -6962,7 +6962,7 @@ IF OBJECT_ID(N'dbo.TblVelratoServiceJobKind', N'U') IS NULL CREATE TABLE [dbo].[
     [EditUser] bigint NULL DEFAULT 0,
     [Enabled] nvarchar(250) NULL,
     [IntervalMinutes] bigint NULL DEFAULT 0,
-    [Kind] bigint NULL DEFAULT 0,
+    [Kind] nvarchar(250) NULL,
     [LastResult] nvarchar(250) NULL,
     [LastRunUtc] datetime NULL,
     [NextRunUtc] datetime NULL)
@@ -6975,7 +6975,7 @@ IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'EditTime') IS NULL ALTER TABLE 
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'EditUser') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Enabled') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Enabled] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'IntervalMinutes') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [IntervalMinutes] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Kind') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Kind] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Kind') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Kind] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'LastResult') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [LastResult] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'LastRunUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [LastRunUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'NextRunUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [NextRunUtc] datetime NULL
@@ -8090,7 +8090,7 @@ IF COL_LENGTH(N'dbo.TblSecurity', N'UserSarType') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblSecurity', N'UserSkipItemMelsavel') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [UserSkipItemMelsavel] bit NULL DEFAULT 0
 
 --[ViewTree]
-IF OBJECT_ID(N'dbo.ViewTree', N'V') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewTree] AS
+IF OBJECT_ID(N'dbo.ViewTree') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewTree] AS
 WITH Chain AS (
     SELECT t.TreeID AS LeafID, t.TreeID AS AncestorID, t.TreeParentID AS NextID, t.TreeLevel AS AncestorLevel, t.TreeName AS AncestorName, 0 AS Steps
     FROM dbo.TblTree t
@@ -8124,7 +8124,7 @@ FROM dbo.TblTree t JOIN Chain c ON c.LeafID = t.TreeID
 GROUP BY t.TreeID, t.TreeParentID, t.TreeNum, t.TreeNumDoted, t.TreeName, t.TreeType, t.TreeLevel, t.TreeGroup, t.HideTree, t.Del')
 
 --[ViewFatora]
-IF OBJECT_ID(N'dbo.ViewFatora', N'V') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewFatora] AS
+IF OBJECT_ID(N'dbo.ViewFatora') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewFatora] AS
 SELECT f.FatoraID, f.DocumentType, f.DocumentNo, f.DocumentDate, f.TreeID, t.TreeName, f.StoreID, f.CurrID, f.BranchID,
     f.TreeCostID, f.FatoraTotal, f.FatoraAlkhasm, f.FatoraAlsafy, f.FatoraAlmadfo, f.FatoraAlbaqy, f.Del, f.DocumentWait, f.SaveUser,
     h.IDNumber AS LineID, h.ItemID, ISNULL(h.ItemName, i.ItemName) AS ItemName, h.UnitID, h.Kmia AS Quantity, h.Sar AS Price,
@@ -8135,7 +8135,7 @@ LEFT JOIN dbo.TblItem i ON i.ItemID = h.ItemID
 LEFT JOIN dbo.TblTree t ON t.TreeID = f.TreeID')
 
 --[ViewAccountCardMembership]
-IF OBJECT_ID(N'dbo.ViewAccountCardMembership', N'V') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewAccountCardMembership] AS
+IF OBJECT_ID(N'dbo.ViewAccountCardMembership') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewAccountCardMembership] AS
 WITH Chain AS (
     SELECT t.TreeID AS LeafID, t.TreeID AS AncestorID, COALESCE(t.CardParentOverrideID, t.TreeParentID) AS NextID, t.TreeLevel AS AncestorLevel, 0 AS Steps
     FROM dbo.TblTree t
@@ -8150,7 +8150,7 @@ FROM Chain c
 WHERE c.AncestorLevel = 2')
 
 --[vw_AdmissionNo]
-IF OBJECT_ID(N'dbo.vw_AdmissionNo', N'V') IS NULL EXEC(N'CREATE VIEW [dbo].[vw_AdmissionNo] AS
+IF OBJECT_ID(N'dbo.vw_AdmissionNo') IS NULL EXEC(N'CREATE VIEW [dbo].[vw_AdmissionNo] AS
 SELECT e.EnterNo, e.SickNo, s.SickName, s.TreeID,
     ISNULL(CONVERT(nvarchar(20), t.TreeNum) + N''-'' + t.TreeName, N'''') AS TreeNameText,
     e.EnterDate, e.EiadaNo, e.DocNo
@@ -8160,7 +8160,7 @@ LEFT JOIN dbo.TblTree t ON t.TreeID = s.TreeID
 WHERE ISNULL(e.Del, 0) <> 1')
 
 --[sp_GetWaitUsingDrugsByAdmissionNo]
-IF OBJECT_ID(N'dbo.sp_GetWaitUsingDrugsByAdmissionNo', N'P') IS NULL EXEC(N'CREATE PROCEDURE [dbo].[sp_GetWaitUsingDrugsByAdmissionNo]
+IF OBJECT_ID(N'dbo.sp_GetWaitUsingDrugsByAdmissionNo') IS NULL EXEC(N'CREATE PROCEDURE [dbo].[sp_GetWaitUsingDrugsByAdmissionNo]
     @EnterNo bigint
 AS
 BEGIN

@@ -336,7 +336,7 @@ CREATE TABLE [dbo].[TblCrmDocument] (
     [DocumentId] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
     [EntityId] bigint NULL DEFAULT 0,
-    [EntityKind] bigint NULL DEFAULT 0,
+    [EntityKind] nvarchar(250) NULL,
     [PartyId] bigint NULL DEFAULT 0,
     [PeriodLabel] nvarchar(250) NULL
 )
@@ -346,7 +346,7 @@ CREATE TABLE [dbo].[TblCrmEvent] (
     [Action] char(1) NULL,
     [Details] nvarchar(max) NULL,
     [EntityId] bigint NULL DEFAULT 0,
-    [EntityKind] bigint NULL DEFAULT 0,
+    [EntityKind] nvarchar(250) NULL,
     [OccurredUtc] datetime NULL,
     [PartyId] bigint NULL DEFAULT 0,
     [UserNo] bigint NULL DEFAULT 0
@@ -356,7 +356,7 @@ GO
 CREATE TABLE [dbo].[TblCrmField] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Archived] nvarchar(250) NULL,
-    [EntityKind] bigint NULL DEFAULT 0
+    [EntityKind] nvarchar(250) NULL
 )
 GO
 
@@ -371,7 +371,7 @@ CREATE TABLE [dbo].[TblCrmLookup] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Archived] nvarchar(250) NULL,
     [ColorKey] nvarchar(250) NULL,
-    [Kind] bigint NULL DEFAULT 0,
+    [Kind] nvarchar(250) NULL,
     [Name] nvarchar(250) NULL,
     [RowVersion] rowversion NOT NULL,
     [SortOrder] int NULL DEFAULT 0
@@ -382,7 +382,7 @@ CREATE TABLE [dbo].[TblCrmMessage] (
     [ContactId] bigint NULL DEFAULT 0,
     [CreatedUtc] datetime2 NULL,
     [EntityId] bigint NULL DEFAULT 0,
-    [EntityKind] bigint NULL DEFAULT 0,
+    [EntityKind] nvarchar(250) NULL,
     [PartyId] bigint NULL DEFAULT 0,
     [Recipient] nvarchar(40) NULL,
     [RequestId] uniqueidentifier NULL,
@@ -411,7 +411,7 @@ CREATE TABLE [dbo].[TblCrmParty] (
 GO
 
 CREATE TABLE [dbo].[TblCrmPreference] (
-    [Kind] bigint NULL DEFAULT 0,
+    [Kind] nvarchar(250) NULL,
     [Name] nvarchar(250) NULL,
     [RowVersion] rowversion NOT NULL,
     [UserNo] bigint NULL DEFAULT 0,
@@ -556,7 +556,7 @@ CREATE TABLE [dbo].[TblDoctorEncounter] (
     [EiadaTypeNo] bigint NULL DEFAULT 0,
     [EncounterDate] datetime NULL,
     [EncounterTime] datetime NULL,
-    [EncounterType] bigint NULL DEFAULT 0,
+    [EncounterType] nvarchar(250) NULL,
     [EnterNo] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [FollowUpDate] datetime NULL,
@@ -1387,7 +1387,7 @@ CREATE TABLE [dbo].[TblItemGift] (
 GO
 
 CREATE TABLE [dbo].[TblItemImportLedger] (
-    [EntityType] bigint NULL DEFAULT 0,
+    [EntityType] nvarchar(250) NULL,
     [ImportBatchKey] nvarchar(250) NULL
 )
 GO
@@ -1477,7 +1477,7 @@ CREATE TABLE [dbo].[TblKhedma] (
     [VisitDon] decimal(18,3) NULL DEFAULT 0,
     [VisitFatra] nvarchar(250) NULL,
     [VisitNo] bigint NULL DEFAULT 0,
-    [VisitType] bigint NULL DEFAULT 0
+    [VisitType] nvarchar(250) NULL
 )
 GO
 
@@ -1837,7 +1837,7 @@ CREATE TABLE [dbo].[TblLabResultValue] (
     [DisplayOrder] int NULL DEFAULT 0,
     [ExpectedText] nvarchar(max) NULL,
     [FieldKey] nvarchar(250) NULL,
-    [FieldKind] bigint NULL DEFAULT 0,
+    [FieldKind] nvarchar(250) NULL,
     [FieldLabel] nvarchar(250) NULL,
     [Filled] nvarchar(250) NULL,
     [GroupName] nvarchar(250) NULL,
@@ -2609,7 +2609,7 @@ CREATE TABLE [dbo].[TblPartyLink] (
     [EditUser] bigint NULL DEFAULT 0,
     [IsCurrent] bit NULL DEFAULT 0,
     [PartyID] bigint NULL DEFAULT 0,
-    [PartyType] bigint NULL DEFAULT 0,
+    [PartyType] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -3677,7 +3677,7 @@ CREATE TABLE [dbo].[TblSick] (
     [AgeMonths] nvarchar(250) NULL,
     [BirthDate] datetime NULL,
     [BloodGroup] nvarchar(250) NULL,
-    [CardType] bigint NULL DEFAULT 0,
+    [CardType] nvarchar(250) NULL,
     [ChCompany] bit NULL DEFAULT 0,
     [ChPrivate] bit NULL DEFAULT 0,
     [ComNo] bigint NULL DEFAULT 0,
@@ -3797,7 +3797,7 @@ CREATE TABLE [dbo].[TblSubLedgerControl] (
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
-    [PartyType] bigint NULL DEFAULT 0,
+    [PartyType] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -4071,7 +4071,7 @@ CREATE TABLE [dbo].[TblTreeCost] (
     [TreeNum] nvarchar(250) NULL,
     [TreeNumDoted] nvarchar(250) NULL,
     [TreeParentID] bigint NULL DEFAULT 0,
-    [TreeType] bigint NULL DEFAULT 0
+    [TreeType] nvarchar(250) NULL
 )
 GO
 
@@ -4314,7 +4314,7 @@ CREATE TABLE [dbo].[TblVelratoServiceJob] (
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [FinishedUtc] datetime NULL,
-    [Kind] bigint NULL DEFAULT 0,
+    [Kind] nvarchar(250) NULL,
     [LeaseOwner] nvarchar(250) NULL,
     [LeaseToken] nvarchar(250) NULL,
     [LeaseUntilUtc] datetime NULL,
@@ -4347,7 +4347,7 @@ CREATE TABLE [dbo].[TblVelratoServiceJobKind] (
     [EditUser] bigint NULL DEFAULT 0,
     [Enabled] nvarchar(250) NULL,
     [IntervalMinutes] bigint NULL DEFAULT 0,
-    [Kind] bigint NULL DEFAULT 0,
+    [Kind] nvarchar(250) NULL,
     [LastResult] nvarchar(250) NULL,
     [LastRunUtc] datetime NULL,
     [NextRunUtc] datetime NULL
