@@ -945,6 +945,42 @@ IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'Status') IS NULL ALTER TABLE [dbo].[T
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SubjectiveSummary') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [SubjectiveSummary] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'VersionNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [VersionNo] nvarchar(250) NULL
 
+--[TblDoctorEncounterAudit]
+IF OBJECT_ID(N'dbo.TblDoctorEncounterAudit', N'U') IS NULL CREATE TABLE [dbo].[TblDoctorEncounterAudit] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ActingDocNo] bigint NULL DEFAULT 0,
+    [ActionKind] nvarchar(50) NULL,
+    [ComputerName] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DetailText] nvarchar(max) NULL,
+    [EncounterID] bigint NULL DEFAULT 0,
+    [EventDate] date NULL,
+    [EventText] nvarchar(max) NULL,
+    [EventTime] time(7) NULL,
+    [EventType] nvarchar(100) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [Section] nvarchar(200) NULL,
+    [SickNo] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'ActingDocNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [ActingDocNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'ActionKind') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [ActionKind] nvarchar(50) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'ComputerName') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [ComputerName] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'Del') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [Del] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'DetailText') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [DetailText] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'EncounterID') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [EncounterID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'EventDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [EventDate] date NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'EventText') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [EventText] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'EventTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [EventTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'EventType') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [EventType] nvarchar(100) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [SaveDate] date NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [SaveUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'Section') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [Section] nvarchar(200) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'SickNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [SickNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'UserNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [UserNo] bigint NULL DEFAULT 0
+
 --[TblDoctorEncounterDiagnosis]
 IF OBJECT_ID(N'dbo.TblDoctorEncounterDiagnosis', N'U') IS NULL CREATE TABLE [dbo].[TblDoctorEncounterDiagnosis] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -2449,6 +2485,7 @@ IF OBJECT_ID(N'dbo.TblKhedma', N'U') IS NULL CREATE TABLE [dbo].[TblKhedma] (
     [EditUser] bigint NULL DEFAULT 0,
     [EiadaNo] bigint NULL DEFAULT 0,
     [EnterNo] bigint NULL DEFAULT 0,
+    [EsalDon] nvarchar(250) NULL,
     [EsalNo] bigint NULL DEFAULT 0,
     [Examination] nvarchar(250) NULL,
     [FatoraID] bigint NULL DEFAULT 0,
@@ -2493,6 +2530,7 @@ IF COL_LENGTH(N'dbo.TblKhedma', N'EditDate') IS NULL ALTER TABLE [dbo].[TblKhedm
 IF COL_LENGTH(N'dbo.TblKhedma', N'EditUser') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [EiadaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'EnterNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [EnterNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblKhedma', N'EsalDon') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [EsalDon] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'EsalNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [EsalNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'Examination') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Examination] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [FatoraID] bigint NULL DEFAULT 0
@@ -5547,7 +5585,8 @@ IF OBJECT_ID(N'dbo.TblScanner', N'U') IS NULL CREATE TABLE [dbo].[TblScanner] (
     [MedicalServiceID] uniqueidentifier NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
-    [SaveUser] bigint NULL DEFAULT 0)
+    [SaveUser] bigint NULL DEFAULT 0,
+    [ScanType] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblScanner', N'Del') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblScanner', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblScanner', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [DeleteTime] time(7) NULL
@@ -5563,6 +5602,7 @@ IF COL_LENGTH(N'dbo.TblScanner', N'MedicalServiceID') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblScanner', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblScanner', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblScanner', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [SaveUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblScanner', N'ScanType') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [ScanType] bigint NULL DEFAULT 0
 
 --[TblSerialNumber]
 IF OBJECT_ID(N'dbo.TblSerialNumber', N'U') IS NULL CREATE TABLE [dbo].[TblSerialNumber] (

@@ -579,6 +579,27 @@ CREATE TABLE [dbo].[TblDoctorEncounter] (
 )
 GO
 
+CREATE TABLE [dbo].[TblDoctorEncounterAudit] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ActingDocNo] bigint NULL DEFAULT 0,
+    [ActionKind] nvarchar(50) NULL,
+    [ComputerName] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DetailText] nvarchar(max) NULL,
+    [EncounterID] bigint NULL DEFAULT 0,
+    [EventDate] date NULL,
+    [EventText] nvarchar(max) NULL,
+    [EventTime] time(7) NULL,
+    [EventType] nvarchar(100) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [Section] nvarchar(200) NULL,
+    [SickNo] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0
+)
+GO
+
 CREATE TABLE [dbo].[TblDoctorEncounterDiagnosis] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
@@ -1449,6 +1470,7 @@ CREATE TABLE [dbo].[TblKhedma] (
     [EditUser] bigint NULL DEFAULT 0,
     [EiadaNo] bigint NULL DEFAULT 0,
     [EnterNo] bigint NULL DEFAULT 0,
+    [EsalDon] nvarchar(250) NULL,
     [EsalNo] bigint NULL DEFAULT 0,
     [Examination] nvarchar(250) NULL,
     [FatoraID] bigint NULL DEFAULT 0,
@@ -3249,7 +3271,8 @@ CREATE TABLE [dbo].[TblScanner] (
     [MedicalServiceID] uniqueidentifier NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
-    [SaveUser] bigint NULL DEFAULT 0
+    [SaveUser] bigint NULL DEFAULT 0,
+    [ScanType] bigint NULL DEFAULT 0
 )
 GO
 
