@@ -274,6 +274,7 @@ IF OBJECT_ID(N'dbo.TblBranch', N'U') IS NULL CREATE TABLE [dbo].[TblBranch] (
     [HideBranch] bit NULL DEFAULT 0,
     [InterBranchTreeID] bigint NULL DEFAULT 0,
     [IsMainBranch] bit NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0)
@@ -296,6 +297,7 @@ IF COL_LENGTH(N'dbo.TblBranch', N'EditUser') IS NULL ALTER TABLE [dbo].[TblBranc
 IF COL_LENGTH(N'dbo.TblBranch', N'HideBranch') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [HideBranch] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBranch', N'InterBranchTreeID') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [InterBranchTreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBranch', N'IsMainBranch') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [IsMainBranch] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblBranch', N'Name') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBranch', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblBranch', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblBranch', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -732,20 +734,26 @@ IF COL_LENGTH(N'dbo.TblCrmVisit', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmVi
 IF OBJECT_ID(N'dbo.TblCurrency', N'U') IS NULL CREATE TABLE [dbo].[TblCurrency] (
     [CurrID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [CurrCost] decimal(18,3) NULL DEFAULT 0,
+    [Currda] decimal(18,3) NULL DEFAULT 0,
     [Currency] nvarchar(250) NULL,
+    [Currma] decimal(18,3) NULL DEFAULT 0,
     [CurrMelsavel] nvarchar(250) NULL,
     [CurrName] nvarchar(250) NULL,
     [CurrNo] bigint NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
     [Sheet_EsalCurrID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblCurrency', N'CurrCost') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [CurrCost] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCurrency', N'Currda') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Currda] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCurrency', N'Currency') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Currency] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblCurrency', N'Currma') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Currma] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCurrency', N'CurrMelsavel') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [CurrMelsavel] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCurrency', N'CurrName') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [CurrName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCurrency', N'CurrNo') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [CurrNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCurrency', N'CurrSarf') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [CurrSarf] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCurrency', N'Del') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Del] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCurrency', N'Name') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCurrency', N'Sheet_EsalCurrID') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Sheet_EsalCurrID] bigint NULL DEFAULT 0
 
 --[TblCurrencyEsalCharge]
@@ -870,6 +878,7 @@ IF COL_LENGTH(N'dbo.TblDoctor', N'TreeID') IS NULL ALTER TABLE [dbo].[TblDoctor]
 --[TblDoctorEncounter]
 IF OBJECT_ID(N'dbo.TblDoctorEncounter', N'U') IS NULL CREATE TABLE [dbo].[TblDoctorEncounter] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AmendmentReason] nvarchar(max) NULL,
     [AssessmentSummary] nvarchar(250) NULL,
     [ChiefComplaint] nvarchar(250) NULL,
     [CompletedDate] date NULL,
@@ -889,6 +898,7 @@ IF OBJECT_ID(N'dbo.TblDoctorEncounter', N'U') IS NULL CREATE TABLE [dbo].[TblDoc
     [EncounterTime] datetime NULL,
     [EncounterType] nvarchar(250) NULL,
     [EnterNo] bigint NULL DEFAULT 0,
+    [EpisodeID] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [FollowUpDate] datetime NULL,
     [IsCompleted] bit NULL DEFAULT 0,
@@ -907,6 +917,7 @@ IF OBJECT_ID(N'dbo.TblDoctorEncounter', N'U') IS NULL CREATE TABLE [dbo].[TblDoc
     [Status] nvarchar(250) NULL,
     [SubjectiveSummary] nvarchar(250) NULL,
     [VersionNo] nvarchar(250) NULL)
+IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'AmendmentReason') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [AmendmentReason] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'AssessmentSummary') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [AssessmentSummary] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'ChiefComplaint') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [ChiefComplaint] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'CompletedDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [CompletedDate] date NULL
@@ -926,6 +937,7 @@ IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EncounterDate') IS NULL ALTER TABLE [
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EncounterTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EncounterTime] datetime NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EncounterType') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EncounterType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EnterNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EnterNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EpisodeID') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EpisodeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'FollowUpDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [FollowUpDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'IsCompleted') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [IsCompleted] bit NULL DEFAULT 0
@@ -984,16 +996,46 @@ IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'UserNo') IS NULL ALTER TABLE [db
 --[TblDoctorEncounterDiagnosis]
 IF OBJECT_ID(N'dbo.TblDoctorEncounterDiagnosis', N'U') IS NULL CREATE TABLE [dbo].[TblDoctorEncounterDiagnosis] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AddToProblemList] nvarchar(250) NULL,
+    [BodySite] nvarchar(250) NULL,
+    [ClinicalStatus] nvarchar(250) NULL,
+    [CodeDisplay] nvarchar(250) NULL,
+    [CodeSystem] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
+    [DiagnosisCode] nvarchar(250) NULL,
     [DiagnosisText] nvarchar(max) NULL,
+    [DiagnosisType] bigint NULL DEFAULT 0,
     [EncounterID] bigint NULL DEFAULT 0,
     [IsPrimary] bit NULL DEFAULT 0,
-    [SequenceNo] bigint NULL DEFAULT 0)
+    [Laterality] nvarchar(250) NULL,
+    [Notes] nvarchar(max) NULL,
+    [OnsetDate] datetime NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SequenceNo] bigint NULL DEFAULT 0,
+    [Severity] varchar(20) NULL,
+    [VerificationStatus] nvarchar(250) NULL)
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'AddToProblemList') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [AddToProblemList] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'BodySite') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [BodySite] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'ClinicalStatus') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [ClinicalStatus] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'CodeDisplay') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [CodeDisplay] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'CodeSystem') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [CodeSystem] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'Del') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [Del] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'DiagnosisCode') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [DiagnosisCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'DiagnosisText') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [DiagnosisText] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'DiagnosisType') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [DiagnosisType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'EncounterID') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [EncounterID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'IsPrimary') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [IsPrimary] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'Laterality') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [Laterality] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'Notes') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [Notes] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'OnsetDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [OnsetDate] datetime NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [SaveDate] date NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'SequenceNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [SequenceNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'Severity') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [Severity] varchar(20) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'VerificationStatus') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [VerificationStatus] nvarchar(250) NULL
 
 --[TblDoctorEncounterFieldValue]
 IF OBJECT_ID(N'dbo.TblDoctorEncounterFieldValue', N'U') IS NULL CREATE TABLE [dbo].[TblDoctorEncounterFieldValue] (
@@ -1040,7 +1082,9 @@ IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'ValueType') IS NULL ALTER T
 --[TblDocType]
 IF OBJECT_ID(N'dbo.TblDocType', N'U') IS NULL CREATE TABLE [dbo].[TblDocType] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
     [DocType] bigint NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblDocType', N'Del') IS NULL ALTER TABLE [dbo].[TblDocType] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDocType', N'DocType') IS NULL ALTER TABLE [dbo].[TblDocType] ADD [DocType] bigint NULL DEFAULT 0
 
 --[TblDocumentClassificationSession]
@@ -1224,6 +1268,7 @@ IF OBJECT_ID(N'dbo.TblEsal', N'U') IS NULL CREATE TABLE [dbo].[TblEsal] (
     [EsalPrinted] nvarchar(250) NULL,
     [EsalSarfTypeWelvezoDriver] decimal(18,3) NULL DEFAULT 0,
     [EsalSarfWelvezoDriver] decimal(18,3) NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
     [FatoraID] bigint NULL DEFAULT 0,
     [FatoraMasrofID] bigint NULL DEFAULT 0,
     [FatoraType] bigint NULL DEFAULT 0,
@@ -1289,6 +1334,7 @@ IF COL_LENGTH(N'dbo.TblEsal', N'EsalNote') IS NULL ALTER TABLE [dbo].[TblEsal] A
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalPrinted') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalPrinted] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalSarfTypeWelvezoDriver') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalSarfTypeWelvezoDriver] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalSarfWelvezoDriver') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalSarfWelvezoDriver] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEsal', N'Family') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [Family] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblEsal', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'FatoraMasrofID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [FatoraMasrofID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'FatoraType') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [FatoraType] bigint NULL DEFAULT 0
@@ -1428,6 +1474,7 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [EstelamType] bigint NULL DEFAULT 0,
     [ExpectedDate] datetime NULL,
     [ExpenseAllocationMode] bigint NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
     [FatoraAlbaqy] decimal(18,3) NULL DEFAULT 0,
     [FatoraAlkhasm] decimal(18,3) NULL DEFAULT 0,
     [FatoraAlmadfo] decimal(18,3) NULL DEFAULT 0,
@@ -1459,6 +1506,7 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [HasMarbleDetails] bit NULL DEFAULT 0,
     [KeyId] bigint NULL DEFAULT 0,
     [ManufacturingBatchVersion] decimal(18,3) NULL DEFAULT 0,
+    [Net] decimal(18,3) NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [OfflineRef] nvarchar(250) NULL,
     [OrderClosedBy] nvarchar(250) NULL,
@@ -1475,11 +1523,13 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [SaveTime] time NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [Sheet] nvarchar(250) NULL,
+    [SheetID] bigint NULL DEFAULT 0,
     [ShiftID] bigint NULL DEFAULT 0,
     [ShippingComID] bigint NULL DEFAULT 0,
     [SourcePrescriptionID] bigint NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0,
     [ToStoreID] bigint NULL DEFAULT 0,
+    [Total] decimal(18,3) NULL DEFAULT 0,
     [ToTreeCostID] bigint NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0,
@@ -1487,6 +1537,7 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [TreeID_Card] bigint NULL DEFAULT 0,
     [TreeID_Khazena] bigint NULL DEFAULT 0,
     [TreeID_Mandob] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0,
     [VarianceAwaiting] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblFatora', N'BillState') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [BillState] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'BranchID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [BranchID] bigint NULL DEFAULT 0
@@ -1521,6 +1572,7 @@ IF COL_LENGTH(N'dbo.TblFatora', N'EstehqaqDate') IS NULL ALTER TABLE [dbo].[TblF
 IF COL_LENGTH(N'dbo.TblFatora', N'EstelamType') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [EstelamType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ExpectedDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ExpectedDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'ExpenseAllocationMode') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ExpenseAllocationMode] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'Family') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Family] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlbaqy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlbaqy] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlkhasm') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlkhasm] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlmadfo') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlmadfo] decimal(18,3) NULL DEFAULT 0
@@ -1552,6 +1604,7 @@ IF COL_LENGTH(N'dbo.TblFatora', N'HajezID') IS NULL ALTER TABLE [dbo].[TblFatora
 IF COL_LENGTH(N'dbo.TblFatora', N'HasMarbleDetails') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [HasMarbleDetails] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'KeyId') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [KeyId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ManufacturingBatchVersion') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ManufacturingBatchVersion] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'Net') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Net] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'Note') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'OfflineRef') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [OfflineRef] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'OrderClosedBy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [OrderClosedBy] nvarchar(250) NULL
@@ -1568,11 +1621,13 @@ IF COL_LENGTH(N'dbo.TblFatora', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblFator
 IF COL_LENGTH(N'dbo.TblFatora', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [SaveTime] time NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'Sheet') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Sheet] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'SheetID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [SheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ShiftID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ShiftID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ShippingComID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ShippingComID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'SourcePrescriptionID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [SourcePrescriptionID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'StoreID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [StoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ToStoreID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ToStoreID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'Total') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Total] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ToTreeCostID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ToTreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'TreeCostID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [TreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'TreeID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [TreeID] bigint NULL DEFAULT 0
@@ -1580,6 +1635,7 @@ IF COL_LENGTH(N'dbo.TblFatora', N'TreeID_2') IS NULL ALTER TABLE [dbo].[TblFator
 IF COL_LENGTH(N'dbo.TblFatora', N'TreeID_Card') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [TreeID_Card] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'TreeID_Khazena') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [TreeID_Khazena] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'TreeID_Mandob') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [TreeID_Mandob] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'UserNo') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [UserNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'VarianceAwaiting') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [VarianceAwaiting] nvarchar(250) NULL
 
 --[TblFatoraCostSource]
@@ -1645,6 +1701,7 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [Almadfo] decimal(18,3) NULL DEFAULT 0,
     [AltahmelQema] decimal(18,3) NULL DEFAULT 0,
     [Altol] decimal(18,3) NULL DEFAULT 0,
+    [BarcodeID] bit NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CarIDNo] nvarchar(250) NULL,
     [CostAllocationPercent] decimal(18,3) NULL DEFAULT 0,
@@ -1656,6 +1713,9 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [CysarexBarcodeID] decimal(18,3) NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
+    [DocumentWait] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
     [EiadaNo] bigint NULL DEFAULT 0,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
     [ExpectedDate] datetime NULL,
@@ -1693,8 +1753,10 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [Printed] int NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
     [ProjectItemID] bigint NULL DEFAULT 0,
+    [QaidID] bigint NULL DEFAULT 0,
     [RecNote] nvarchar(max) NULL,
     [Sar] decimal(18,3) NULL DEFAULT 0,
+    [SaveUser] bigint NULL DEFAULT 0,
     [SilaLineOrder] bigint NULL DEFAULT 0,
     [SlahiaDate] date NULL,
     [StoreID] bigint NULL DEFAULT 0,
@@ -1715,6 +1777,7 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Alhozma') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Almadfo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Almadfo] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'AltahmelQema') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [AltahmelQema] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Altol') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Altol] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'BarcodeID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [BarcodeID] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'BranchID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CarIDNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CarIDNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CostAllocationPercent') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CostAllocationPercent] decimal(18,3) NULL DEFAULT 0
@@ -1726,6 +1789,9 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CysarexBarcode') IS NULL ALTER TABLE [db
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CysarexBarcodeID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CysarexBarcodeID] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'DocNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [DocNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [DocumentType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'DocumentWait') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [DocumentWait] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'EditDate') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [EditDate] date NULL
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'EditTime') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [EiadaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'EiadaTypeNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [EiadaTypeNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ExpectedDate') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ExpectedDate] datetime NULL
@@ -1763,8 +1829,10 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Note') IS NULL ALTER TABLE [dbo].[TblFat
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Printed') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Printed] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ProjectID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ProjectID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ProjectItemID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ProjectItemID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'QaidID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [QaidID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'RecNote') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [RecNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Sar') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Sar] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'SilaLineOrder') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [SilaLineOrder] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'SlahiaDate') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [SlahiaDate] date NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'StoreID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [StoreID] bigint NULL DEFAULT 0
@@ -1819,6 +1887,7 @@ IF OBJECT_ID(N'dbo.TblFinancialTxn', N'U') IS NULL CREATE TABLE [dbo].[TblFinanc
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
     [FinancialTxnID] bigint NULL DEFAULT 0,
     [HeaderTreeCostID] bigint NULL DEFAULT 0,
     [HeaderTreeID] bigint NULL DEFAULT 0,
@@ -1852,6 +1921,7 @@ IF COL_LENGTH(N'dbo.TblFinancialTxn', N'DocumentWait') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'EditDate') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'EditTime') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'EditUser') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFinancialTxn', N'Family') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [Family] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'FinancialTxnID') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [FinancialTxnID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'HeaderTreeCostID') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [HeaderTreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'HeaderTreeID') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [HeaderTreeID] bigint NULL DEFAULT 0
@@ -1913,6 +1983,7 @@ IF OBJECT_ID(N'dbo.TblGarmetraAmal', N'U') IS NULL CREATE TABLE [dbo].[TblGarmet
     [OrderFatoraID] bigint NULL DEFAULT 0,
     [OrderSheetID] bigint NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
+    [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidID_GarmetraAmalClose] bigint NULL DEFAULT 0,
     [QaidID_GarmetraAmalCost] bigint NULL DEFAULT 0,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -1944,6 +2015,7 @@ IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'ItemID') IS NULL ALTER TABLE [dbo].[TblG
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'OrderFatoraID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [OrderFatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'OrderSheetID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [OrderSheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'ProjectID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [ProjectID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'ProjectItemID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [ProjectItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'QaidID_GarmetraAmalClose') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [QaidID_GarmetraAmalClose] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'QaidID_GarmetraAmalCost') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [QaidID_GarmetraAmalCost] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -2005,8 +2077,10 @@ IF COL_LENGTH(N'dbo.TblGeneralArchiveFolder', N'SaveUser') IS NULL ALTER TABLE [
 
 --[TblGroupAndSheet]
 IF OBJECT_ID(N'dbo.TblGroupAndSheet', N'U') IS NULL CREATE TABLE [dbo].[TblGroupAndSheet] (
+    [DocumentType] bigint NULL DEFAULT 0,
     [GroupNo] bigint NULL DEFAULT 0,
     [SheetID] bigint NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblGroupAndSheet', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblGroupAndSheet] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGroupAndSheet', N'GroupNo') IS NULL ALTER TABLE [dbo].[TblGroupAndSheet] ADD [GroupNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGroupAndSheet', N'SheetID') IS NULL ALTER TABLE [dbo].[TblGroupAndSheet] ADD [SheetID] bigint NULL DEFAULT 0
 
@@ -2098,6 +2172,7 @@ IF OBJECT_ID(N'dbo.TblInventoryEffectiveMovementLink', N'U') IS NULL CREATE TABL
     [OriginDocumentType] bigint NULL DEFAULT 0,
     [OriginFatoraID] bigint NULL DEFAULT 0,
     [RecordedBy] nvarchar(250) NULL,
+    [SheetID] bigint NULL DEFAULT 0,
     [SourceDocumentType] bigint NULL DEFAULT 0,
     [SourceFatoraID] bigint NULL DEFAULT 0,
     [SourceJardSessionLineID] bigint NULL DEFAULT 0,
@@ -2115,6 +2190,7 @@ IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'NominalDate') IS NULL 
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'OriginDocumentType') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [OriginDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'OriginFatoraID') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [OriginFatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'RecordedBy') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [RecordedBy] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'SheetID') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [SheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'SourceDocumentType') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [SourceDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'SourceFatoraID') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [SourceFatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'SourceJardSessionLineID') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [SourceJardSessionLineID] bigint NULL DEFAULT 0
@@ -2232,6 +2308,7 @@ IF COL_LENGTH(N'dbo.TblInvoicePaymentPreference', N'ShowPaymentForm') IS NULL AL
 IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [ItemID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Attribute] nvarchar(250) NULL,
+    [Balance] decimal(18,3) NULL DEFAULT 0,
     [CarHajez] decimal(18,3) NULL DEFAULT 0,
     [CarHajezDate] datetime NULL,
     [CarHajezName] nvarchar(250) NULL,
@@ -2243,6 +2320,7 @@ IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [CarStoreDate] datetime NULL,
     [CarStoreName] nvarchar(250) NULL,
     [CarYearMade] nvarchar(250) NULL,
+    [CategoryID] bigint NULL DEFAULT 0,
     [CollapsedName] nvarchar(250) NULL,
     [DefultItemBarcode] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
@@ -2259,6 +2337,7 @@ IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [IsMorajaa] bit NULL DEFAULT 0,
     [IsRoom] bit NULL DEFAULT 0,
     [ItemAlwasf] nvarchar(max) NULL,
+    [ItemBarcode] nvarchar(250) NULL,
     [ItemBarPrinter] nvarchar(250) NULL,
     [ItemCost] decimal(21,6) NULL DEFAULT 0,
     [ItemCurrID] bigint NULL DEFAULT 0,
@@ -2297,6 +2376,7 @@ IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [MontajColor3] nvarchar(250) NULL,
     [MontajColor4] nvarchar(250) NULL,
     [MontajColor5] nvarchar(250) NULL,
+    [Name] nvarchar(250) NULL,
     [RoomCareType] bigint NULL DEFAULT 0,
     [RoomCount] bigint NULL DEFAULT 0,
     [RoomFloor] nvarchar(250) NULL,
@@ -2304,8 +2384,13 @@ IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [RoomStatus] decimal(18,3) NULL DEFAULT 0,
     [RoomType] bigint NULL DEFAULT 0,
     [SmartDeviceID] bigint NULL DEFAULT 0,
-    [Stock] nvarchar(250) NULL)
+    [SortOrder] int NULL DEFAULT 0,
+    [Stock] nvarchar(250) NULL,
+    [TreeID] bigint NULL DEFAULT 0,
+    [UnitID] bigint NULL DEFAULT 0,
+    [Value] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblItem', N'Attribute') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Attribute] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'Balance') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Balance] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'CarHajez') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarHajez] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'CarHajezDate') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarHajezDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CarHajezName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarHajezName] nvarchar(250) NULL
@@ -2317,6 +2402,7 @@ IF COL_LENGTH(N'dbo.TblItem', N'CarStore') IS NULL ALTER TABLE [dbo].[TblItem] A
 IF COL_LENGTH(N'dbo.TblItem', N'CarStoreDate') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarStoreDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CarStoreName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarStoreName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CarYearMade') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarYearMade] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'CategoryID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CategoryID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'CollapsedName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CollapsedName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'DefultItemBarcode') IS NULL ALTER TABLE [dbo].[TblItem] ADD [DefultItemBarcode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'Del') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Del] int NULL DEFAULT 0
@@ -2333,6 +2419,7 @@ IF COL_LENGTH(N'dbo.TblItem', N'IsKashf') IS NULL ALTER TABLE [dbo].[TblItem] AD
 IF COL_LENGTH(N'dbo.TblItem', N'IsMorajaa') IS NULL ALTER TABLE [dbo].[TblItem] ADD [IsMorajaa] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'IsRoom') IS NULL ALTER TABLE [dbo].[TblItem] ADD [IsRoom] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemAlwasf') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemAlwasf] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'ItemBarcode') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemBarcode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemBarPrinter') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemBarPrinter] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemCost') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemCost] decimal(21,6) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemCurrID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemCurrID] bigint NULL DEFAULT 0
@@ -2371,6 +2458,7 @@ IF COL_LENGTH(N'dbo.TblItem', N'MontajColor2') IS NULL ALTER TABLE [dbo].[TblIte
 IF COL_LENGTH(N'dbo.TblItem', N'MontajColor3') IS NULL ALTER TABLE [dbo].[TblItem] ADD [MontajColor3] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'MontajColor4') IS NULL ALTER TABLE [dbo].[TblItem] ADD [MontajColor4] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'MontajColor5') IS NULL ALTER TABLE [dbo].[TblItem] ADD [MontajColor5] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'Name') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'RoomCareType') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomCareType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'RoomCount') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomCount] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'RoomFloor') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomFloor] nvarchar(250) NULL
@@ -2378,7 +2466,11 @@ IF COL_LENGTH(N'dbo.TblItem', N'RoomNo') IS NULL ALTER TABLE [dbo].[TblItem] ADD
 IF COL_LENGTH(N'dbo.TblItem', N'RoomStatus') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomStatus] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'RoomType') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'SmartDeviceID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [SmartDeviceID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'SortOrder') IS NULL ALTER TABLE [dbo].[TblItem] ADD [SortOrder] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'Stock') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Stock] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'TreeID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [TreeID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'UnitID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [UnitID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'Value') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Value] decimal(18,3) NULL DEFAULT 0
 
 --[TblItemGift]
 IF OBJECT_ID(N'dbo.TblItemGift', N'U') IS NULL CREATE TABLE [dbo].[TblItemGift] (
@@ -2500,6 +2592,7 @@ IF OBJECT_ID(N'dbo.TblKhedma', N'U') IS NULL CREATE TABLE [dbo].[TblKhedma] (
     [PayMethod] nvarchar(250) NULL,
     [Prescription] nvarchar(250) NULL,
     [QaidID] bigint NULL DEFAULT 0,
+    [RequestedDate] datetime NULL,
     [RoomChargeEnterNo] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -2545,6 +2638,7 @@ IF COL_LENGTH(N'dbo.TblKhedma', N'PatientHistory') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblKhedma', N'PayMethod') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [PayMethod] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'Prescription') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Prescription] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'QaidID') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [QaidID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblKhedma', N'RequestedDate') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [RequestedDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'RoomChargeEnterNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [RoomChargeEnterNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [SaveTime] time(7) NULL
@@ -2718,11 +2812,13 @@ IF OBJECT_ID(N'dbo.TblLabExternalRequest', N'U') IS NULL CREATE TABLE [dbo].[Tbl
     [EiadaNo] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [PostedQaidID] bigint NULL DEFAULT 0,
+    [RequestedDate] datetime NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [Sex] nvarchar(250) NULL,
     [SickNo] bigint NULL DEFAULT 0,
+    [SourceEncounterID] bigint NULL DEFAULT 0,
     [SupplierTreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'BirthDate') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [BirthDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'CaseName') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [CaseName] nvarchar(250) NULL
@@ -2734,11 +2830,13 @@ IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'EditUser') IS NULL ALTER TABLE [db
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [EiadaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'Note') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'PostedQaidID') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [PostedQaidID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'RequestedDate') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [RequestedDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'Sex') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [Sex] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SickNo') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SickNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SourceEncounterID') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SourceEncounterID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SupplierTreeID') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SupplierTreeID] bigint NULL DEFAULT 0
 
 --[TblLabInstrument]
@@ -2813,7 +2911,8 @@ IF OBJECT_ID(N'dbo.TblLabNormalValue', N'U') IS NULL CREATE TABLE [dbo].[TblLabN
     [EiadaNo] bigint NULL DEFAULT 0,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
-    [LabMahlolNo] bigint NULL DEFAULT 0)
+    [LabMahlolNo] bigint NULL DEFAULT 0,
+    [LabNormalValue] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'Del') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [DeleteUser] bigint NULL DEFAULT 0
@@ -2821,6 +2920,7 @@ IF COL_LENGTH(N'dbo.TblLabNormalValue', N'EiadaNo') IS NULL ALTER TABLE [dbo].[T
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'EiadaTypeNo') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [EiadaTypeNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'ItemID') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'LabMahlolNo') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [LabMahlolNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabNormalValue', N'LabNormalValue') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [LabNormalValue] decimal(18,3) NULL DEFAULT 0
 
 --[TblLabProfileReference]
 IF OBJECT_ID(N'dbo.TblLabProfileReference', N'U') IS NULL CREATE TABLE [dbo].[TblLabProfileReference] (
@@ -3125,15 +3225,19 @@ IF OBJECT_ID(N'dbo.TblLabResultTemplateField', N'U') IS NULL CREATE TABLE [dbo].
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [EiadaName] nvarchar(250) NULL,
+    [ExamNo] bigint NULL DEFAULT 0,
     [FieldKey] nvarchar(250) NULL,
     [FieldKind] nvarchar(250) NULL,
     [FieldLabel] nvarchar(250) NULL,
     [GroupName] nvarchar(250) NULL,
     [IsRequired] bit NULL DEFAULT 0,
+    [ItemCode] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [TemplateID] bigint NULL DEFAULT 0,
+    [TemplateTitle] nvarchar(250) NULL,
     [UnitLabel] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'ConfigOptions') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [ConfigOptions] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'Del') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [Del] int NULL DEFAULT 0
@@ -3141,15 +3245,19 @@ IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'DisplayOrder') IS NULL ALTER T
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'EditDate') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'EditTime') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'EditUser') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'EiadaName') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [EiadaName] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'ExamNo') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [ExamNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'FieldKey') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [FieldKey] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'FieldKind') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [FieldKind] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'FieldLabel') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [FieldLabel] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'GroupName') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [GroupName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'IsRequired') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [IsRequired] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'ItemCode') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [ItemCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'TemplateID') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [TemplateID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'TemplateTitle') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [TemplateTitle] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'UnitLabel') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [UnitLabel] nvarchar(250) NULL
 
 --[TblLabResultValue]
@@ -3487,6 +3595,7 @@ IF OBJECT_ID(N'dbo.TblManufacturingBatchContribution', N'U') IS NULL CREATE TABL
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [OutputLineID] bigint NULL DEFAULT 0,
+    [Quantity] decimal(18,3) NULL DEFAULT 0,
     [RawLineID] bigint NULL DEFAULT 0,
     [RecipeLineID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'ActualBaseQuantity') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [ActualBaseQuantity] decimal(18,3) NULL DEFAULT 0
@@ -3494,6 +3603,7 @@ IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'ActualCost') IS NULL A
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'OutputLineID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [OutputLineID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'Quantity') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [Quantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'RawLineID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [RawLineID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'RecipeLineID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [RecipeLineID] bigint NULL DEFAULT 0
 
@@ -3679,6 +3789,9 @@ IF OBJECT_ID(N'dbo.TblMarbleCutWage', N'U') IS NULL CREATE TABLE [dbo].[TblMarbl
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [GroupID] bigint NULL DEFAULT 0,
     [ItemNisbaID] bigint NULL DEFAULT 0,
@@ -3686,6 +3799,7 @@ IF OBJECT_ID(N'dbo.TblMarbleCutWage', N'U') IS NULL CREATE TABLE [dbo].[TblMarbl
     [NetMaterialCurrency] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
     [TechnicianName] nvarchar(250) NULL,
     [TechnicianTreeID] bigint NULL DEFAULT 0,
     [WageBase] decimal(18,3) NULL DEFAULT 0,
@@ -3698,6 +3812,9 @@ IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'DeleteDate') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [DeleteUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [DocumentType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [EditDate] date NULL
+IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [EditTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'EditUser') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'GroupID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [GroupID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'ItemNisbaID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [ItemNisbaID] bigint NULL DEFAULT 0
@@ -3705,6 +3822,7 @@ IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'MaterialLineID') IS NULL ALTER TABLE [d
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'NetMaterialCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [NetMaterialCurrency] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'TechnicianName') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [TechnicianName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'TechnicianTreeID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [TechnicianTreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'WageBase') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [WageBase] decimal(18,3) NULL DEFAULT 0
@@ -3803,6 +3921,7 @@ IF COL_LENGTH(N'dbo.TblMarbleGroup', N'WidthCm') IS NULL ALTER TABLE [dbo].[TblM
 
 --[TblMarbleOperation]
 IF OBJECT_ID(N'dbo.TblMarbleOperation', N'U') IS NULL CREATE TABLE [dbo].[TblMarbleOperation] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Category] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
@@ -3813,9 +3932,11 @@ IF OBJECT_ID(N'dbo.TblMarbleOperation', N'U') IS NULL CREATE TABLE [dbo].[TblMar
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [FatoraHarakaID] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [GroupID] bigint NULL DEFAULT 0,
     [InvoiceLineID] bigint NULL DEFAULT 0,
+    [ItemNisbaID] bigint NULL DEFAULT 0,
     [ManualSalesQuantity] decimal(18,3) NULL DEFAULT 0,
     [ManualWageQuantity] decimal(18,3) NULL DEFAULT 0,
     [NetServiceCurrency] decimal(18,3) NULL DEFAULT 0,
@@ -3849,9 +3970,11 @@ IF COL_LENGTH(N'dbo.TblMarbleOperation', N'Edges') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'EditUser') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleOperation', N'FatoraHarakaID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [FatoraHarakaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'GroupID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [GroupID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'InvoiceLineID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [InvoiceLineID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleOperation', N'ItemNisbaID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [ItemNisbaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'ManualSalesQuantity') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [ManualSalesQuantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'ManualWageQuantity') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [ManualWageQuantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'NetServiceCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [NetServiceCurrency] decimal(18,3) NULL DEFAULT 0
@@ -4283,6 +4406,7 @@ IF COL_LENGTH(N'dbo.TblMedicalSpecialtyModule', N'SortOrder') IS NULL ALTER TABL
 
 --[TblMedicalTextTemplate]
 IF OBJECT_ID(N'dbo.TblMedicalTextTemplate', N'U') IS NULL CREATE TABLE [dbo].[TblMedicalTextTemplate] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
@@ -4594,14 +4718,22 @@ IF OBJECT_ID(N'dbo.TblPatientProblemList', N'U') IS NULL CREATE TABLE [dbo].[Tbl
     [CurrentTreatment] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [Notes] nvarchar(max) NULL,
+    [OnsetDate] datetime NULL,
     [ProblemName] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
     [Severity] varchar(20) NULL,
     [SickNo] bigint NULL DEFAULT 0,
     [Status] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'CurrentTreatment') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [CurrentTreatment] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'Del') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'Notes') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [Notes] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblPatientProblemList', N'OnsetDate') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [OnsetDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'ProblemName') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [ProblemName] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblPatientProblemList', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [SaveDate] date NULL
+IF COL_LENGTH(N'dbo.TblPatientProblemList', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblPatientProblemList', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'Severity') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [Severity] varchar(20) NULL
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'SickNo') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [SickNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'Status') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [Status] nvarchar(250) NULL
@@ -4645,8 +4777,10 @@ IF COL_LENGTH(N'dbo.TblPresFrquency', N'TimesPerDay') IS NULL ALTER TABLE [dbo].
 
 --[TblPresName]
 IF OBJECT_ID(N'dbo.TblPresName', N'U') IS NULL CREATE TABLE [dbo].[TblPresName] (
+    [Del] int NULL DEFAULT 0,
     [MedicationId] bigint NULL DEFAULT 0,
     [MedicationName] nvarchar(250) NULL)
+IF COL_LENGTH(N'dbo.TblPresName', N'Del') IS NULL ALTER TABLE [dbo].[TblPresName] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresName', N'MedicationId') IS NULL ALTER TABLE [dbo].[TblPresName] ADD [MedicationId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresName', N'MedicationName') IS NULL ALTER TABLE [dbo].[TblPresName] ADD [MedicationName] nvarchar(250) NULL
 
@@ -5113,6 +5247,7 @@ IF OBJECT_ID(N'dbo.TblProject', N'U') IS NULL CREATE TABLE [dbo].[TblProject] (
     [EditUser] bigint NULL DEFAULT 0,
     [EstimatedCost] decimal(18,3) NULL DEFAULT 0,
     [HideProject] bit NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
     [ProjectDetails] nvarchar(max) NULL,
     [ProjectName] nvarchar(250) NULL,
     [ProjectNo] bigint NULL DEFAULT 0,
@@ -5137,6 +5272,7 @@ IF COL_LENGTH(N'dbo.TblProject', N'EditTime') IS NULL ALTER TABLE [dbo].[TblProj
 IF COL_LENGTH(N'dbo.TblProject', N'EditUser') IS NULL ALTER TABLE [dbo].[TblProject] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProject', N'EstimatedCost') IS NULL ALTER TABLE [dbo].[TblProject] ADD [EstimatedCost] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProject', N'HideProject') IS NULL ALTER TABLE [dbo].[TblProject] ADD [HideProject] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProject', N'Name') IS NULL ALTER TABLE [dbo].[TblProject] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProject', N'ProjectDetails') IS NULL ALTER TABLE [dbo].[TblProject] ADD [ProjectDetails] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblProject', N'ProjectName') IS NULL ALTER TABLE [dbo].[TblProject] ADD [ProjectName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProject', N'ProjectNo') IS NULL ALTER TABLE [dbo].[TblProject] ADD [ProjectNo] bigint NULL DEFAULT 0
@@ -5157,6 +5293,7 @@ IF OBJECT_ID(N'dbo.TblProjectItem', N'U') IS NULL CREATE TABLE [dbo].[TblProject
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [HideItem] bit NULL DEFAULT 0,
+    [ItemCount] int NULL DEFAULT 0,
     [ItemName] nvarchar(max) NULL,
     [ItemNo] nvarchar(250) NULL,
     [LastAlertThreshold] decimal(18,3) NULL DEFAULT 0,
@@ -5175,6 +5312,7 @@ IF COL_LENGTH(N'dbo.TblProjectItem', N'EditDate') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblProjectItem', N'EditTime') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblProjectItem', N'EditUser') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProjectItem', N'HideItem') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [HideItem] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProjectItem', N'ItemCount') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [ItemCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProjectItem', N'ItemName') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [ItemName] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblProjectItem', N'ItemNo') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [ItemNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProjectItem', N'LastAlertThreshold') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [LastAlertThreshold] decimal(18,3) NULL DEFAULT 0
@@ -5247,6 +5385,7 @@ IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'WithinTolerance') IS NULL ALTER TABL
 --[TblQaid]
 IF OBJECT_ID(N'dbo.TblQaid', N'U') IS NULL CREATE TABLE [dbo].[TblQaid] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Amount] decimal(18,3) NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [Curr] nvarchar(250) NULL,
     [CurrCost] decimal(18,3) NULL DEFAULT 0,
@@ -5264,6 +5403,7 @@ IF OBJECT_ID(N'dbo.TblQaid', N'U') IS NULL CREATE TABLE [dbo].[TblQaid] (
     [EnterNo] bigint NULL DEFAULT 0,
     [GarmetraAmalHarakaType] bigint NULL DEFAULT 0,
     [GarmetraAmalID] bigint NULL DEFAULT 0,
+    [LineCount] bigint NULL DEFAULT 0,
     [LineDate] datetime NULL,
     [ma] decimal(18,3) NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
@@ -5277,6 +5417,7 @@ IF OBJECT_ID(N'dbo.TblQaid', N'U') IS NULL CREATE TABLE [dbo].[TblQaid] (
     [SilaLineOrder] bigint NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblQaid', N'Amount') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [Amount] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'BranchID') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'Curr') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [Curr] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblQaid', N'CurrCost') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [CurrCost] decimal(18,3) NULL DEFAULT 0
@@ -5294,6 +5435,7 @@ IF COL_LENGTH(N'dbo.TblQaid', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblQaid] AD
 IF COL_LENGTH(N'dbo.TblQaid', N'EnterNo') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [EnterNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'GarmetraAmalHarakaType') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [GarmetraAmalHarakaType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'GarmetraAmalID') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [GarmetraAmalID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblQaid', N'LineCount') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [LineCount] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'LineDate') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [LineDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblQaid', N'ma') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [ma] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'Note') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [Note] nvarchar(max) NULL
@@ -5325,6 +5467,7 @@ IF OBJECT_ID(N'dbo.TblQaidNo', N'U') IS NULL CREATE TABLE [dbo].[TblQaidNo] (
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
     [IsQaidFirst] bit NULL DEFAULT 0,
     [IsQaidLast] bigint NULL DEFAULT 0,
     [KeyId] bigint NULL DEFAULT 0,
@@ -5357,6 +5500,7 @@ IF COL_LENGTH(N'dbo.TblQaidNo', N'DocumentWait') IS NULL ALTER TABLE [dbo].[TblQ
 IF COL_LENGTH(N'dbo.TblQaidNo', N'EditDate') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'EditTime') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'EditUser') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblQaidNo', N'Family') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [Family] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'IsQaidFirst') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [IsQaidFirst] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'IsQaidLast') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [IsQaidLast] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'KeyId') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [KeyId] bigint NULL DEFAULT 0
@@ -5675,8 +5819,11 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [IsMainBranch] bit NULL DEFAULT 0,
     [IsQaidFirst] bit NULL DEFAULT 0,
     [KhazenaID] bigint NULL DEFAULT 0,
+    [KmiaPay] decimal(18,3) NULL DEFAULT 0,
+    [KmiaShra] decimal(18,3) NULL DEFAULT 0,
     [LoanTo] nvarchar(250) NULL,
     [LoanUtc] datetime NULL,
+    [Name] nvarchar(250) NULL,
     [NewAfterSave] bit NULL DEFAULT 0,
     [NextNumber] bigint NULL DEFAULT 0,
     [NumberPadding] nvarchar(250) NULL,
@@ -5688,6 +5835,7 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [OrderWorkflow] decimal(18,3) NULL DEFAULT 0,
     [Padding] nvarchar(250) NULL,
     [PaperType] bigint NULL DEFAULT 0,
+    [Prefix] nvarchar(250) NULL,
     [PrintAfterSave] bit NULL DEFAULT 0,
     [PrintFatoraDirect] bit NULL DEFAULT 0,
     [PrintFatoraTaslem] decimal(18,3) NULL DEFAULT 0,
@@ -5788,8 +5936,11 @@ IF COL_LENGTH(N'dbo.TblSheet', N'ID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [
 IF COL_LENGTH(N'dbo.TblSheet', N'IsMainBranch') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [IsMainBranch] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'IsQaidFirst') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [IsQaidFirst] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'KhazenaID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [KhazenaID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'KmiaPay') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [KmiaPay] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'KmiaShra') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [KmiaShra] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'LoanTo') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [LoanTo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'LoanUtc') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [LoanUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'Name') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'NewAfterSave') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NewAfterSave] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'NextNumber') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NextNumber] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'NumberPadding') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberPadding] nvarchar(250) NULL
@@ -5801,6 +5952,7 @@ IF COL_LENGTH(N'dbo.TblSheet', N'OpeningCash') IS NULL ALTER TABLE [dbo].[TblShe
 IF COL_LENGTH(N'dbo.TblSheet', N'OrderWorkflow') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OrderWorkflow] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'Padding') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Padding] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'PaperType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PaperType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'Prefix') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Prefix] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'PrintAfterSave') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintAfterSave] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'PrintFatoraDirect') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintFatoraDirect] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'PrintFatoraTaslem') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintFatoraTaslem] decimal(18,3) NULL DEFAULT 0
@@ -5854,8 +6006,10 @@ IF COL_LENGTH(N'dbo.TblSheet', N'YearNo') IS NULL ALTER TABLE [dbo].[TblSheet] A
 
 --[TblShippingCompany]
 IF OBJECT_ID(N'dbo.TblShippingCompany', N'U') IS NULL CREATE TABLE [dbo].[TblShippingCompany] (
+    [Del] int NULL DEFAULT 0,
     [ShippingComID] bigint NULL DEFAULT 0,
     [ShippingComName] nvarchar(250) NULL)
+IF COL_LENGTH(N'dbo.TblShippingCompany', N'Del') IS NULL ALTER TABLE [dbo].[TblShippingCompany] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblShippingCompany', N'ShippingComID') IS NULL ALTER TABLE [dbo].[TblShippingCompany] ADD [ShippingComID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblShippingCompany', N'ShippingComName') IS NULL ALTER TABLE [dbo].[TblShippingCompany] ADD [ShippingComName] nvarchar(250) NULL
 
@@ -5955,6 +6109,7 @@ IF OBJECT_ID(N'dbo.TblSilaBranchLocalCopy', N'U') IS NULL CREATE TABLE [dbo].[Tb
     [MachineName] nvarchar(250) NULL,
     [ProgramVersion] nvarchar(250) NULL,
     [ReconcileDiff] int NULL DEFAULT 0,
+    [ReconcileText] nvarchar(max) NULL,
     [ReconcileUtc] datetime2(0) NULL,
     [RegisteredUtc] datetime2(0) NULL,
     [ServerName] nvarchar(250) NULL)
@@ -5966,6 +6121,7 @@ IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'MachineKey') IS NULL ALTER TABLE 
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'MachineName') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [MachineName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'ProgramVersion') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [ProgramVersion] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'ReconcileDiff') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [ReconcileDiff] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'ReconcileText') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [ReconcileText] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'ReconcileUtc') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [ReconcileUtc] datetime2(0) NULL
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'RegisteredUtc') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [RegisteredUtc] datetime2(0) NULL
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'ServerName') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [ServerName] nvarchar(250) NULL
@@ -5999,11 +6155,15 @@ IF OBJECT_ID(N'dbo.TblStore', N'U') IS NULL CREATE TABLE [dbo].[TblStore] (
     [StoreID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [BranchID] bigint NULL DEFAULT 0,
     [FixedAssetID] bigint NULL DEFAULT 0,
+    [ItemID] bigint NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
     [NetPeriodBaseQuantity] decimal(18,3) NULL DEFAULT 0,
     [StoreName] nvarchar(250) NULL,
     [StoreTreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblStore', N'BranchID') IS NULL ALTER TABLE [dbo].[TblStore] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStore', N'FixedAssetID') IS NULL ALTER TABLE [dbo].[TblStore] ADD [FixedAssetID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblStore', N'ItemID') IS NULL ALTER TABLE [dbo].[TblStore] ADD [ItemID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblStore', N'Name') IS NULL ALTER TABLE [dbo].[TblStore] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblStore', N'NetPeriodBaseQuantity') IS NULL ALTER TABLE [dbo].[TblStore] ADD [NetPeriodBaseQuantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStore', N'StoreName') IS NULL ALTER TABLE [dbo].[TblStore] ADD [StoreName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblStore', N'StoreTreeID') IS NULL ALTER TABLE [dbo].[TblStore] ADD [StoreTreeID] bigint NULL DEFAULT 0
@@ -6011,10 +6171,14 @@ IF COL_LENGTH(N'dbo.TblStore', N'StoreTreeID') IS NULL ALTER TABLE [dbo].[TblSto
 --[TblStoreItem]
 IF OBJECT_ID(N'dbo.TblStoreItem', N'U') IS NULL CREATE TABLE [dbo].[TblStoreItem] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ItemCost] decimal(21,6) NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
+    [Qty] decimal(18,3) NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0,
     [StoreMelsavel] decimal(18,3) NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblStoreItem', N'ItemCost') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [ItemCost] decimal(21,6) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreItem', N'ItemID') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [ItemID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblStoreItem', N'Qty') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [Qty] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreItem', N'StoreID') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [StoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreItem', N'StoreMelsavel') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [StoreMelsavel] decimal(18,3) NULL DEFAULT 0
 
@@ -6232,6 +6396,9 @@ IF OBJECT_ID(N'dbo.TblTelegramBotUser', N'U') IS NULL CREATE TABLE [dbo].[TblTel
     [ChatId] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DisplayName] nvarchar(250) NULL,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
     [FirstSeenAt] datetime NULL,
     [LastLoginAt] datetime NULL,
     [SaveDate] date NULL,
@@ -6244,6 +6411,9 @@ IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'ApprovedByUser') IS NULL ALTER TABLE 
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'ChatId') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [ChatId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'Del') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'DisplayName') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [DisplayName] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'EditDate') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [EditDate] date NULL
+IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'EditTime') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [EditTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'EditUser') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'FirstSeenAt') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [FirstSeenAt] datetime NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'LastLoginAt') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [LastLoginAt] datetime NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [SaveDate] date NULL
@@ -6369,6 +6539,7 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [TreeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AccountClass] nvarchar(250) NULL,
     [AccountClassManual] nvarchar(250) NULL,
+    [Amount] decimal(18,3) NULL DEFAULT 0,
     [CarColor] nvarchar(250) NULL,
     [CarCountry] nvarchar(250) NULL,
     [CardParentOverrideID] bigint NULL DEFAULT 0,
@@ -6383,6 +6554,7 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [ChShowInAllTreeCost] bit NULL DEFAULT 0,
     [ContCode] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
+    [DisplayName] nvarchar(250) NULL,
     [DocumentClassification] tinyint NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time NULL,
@@ -6411,7 +6583,9 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [MelsavelFirstDa] decimal(18,3) NULL DEFAULT 0,
     [MelsavelFirstMa] decimal(18,3) NULL DEFAULT 0,
     [MobileNo] nvarchar(250) NULL,
+    [Name] nvarchar(250) NULL,
     [ParentID] bigint NULL DEFAULT 0,
+    [PayrollGroup] nvarchar(100) NULL,
     [RealCheckOutDate] datetime NULL,
     [RoomStatus] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
@@ -6440,6 +6614,7 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [WelvezoDriverTreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblTree', N'AccountClass') IS NULL ALTER TABLE [dbo].[TblTree] ADD [AccountClass] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'AccountClassManual') IS NULL ALTER TABLE [dbo].[TblTree] ADD [AccountClassManual] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTree', N'Amount') IS NULL ALTER TABLE [dbo].[TblTree] ADD [Amount] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'CarColor') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarColor] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'CarCountry') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarCountry] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'CardParentOverrideID') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CardParentOverrideID] bigint NULL DEFAULT 0
@@ -6454,6 +6629,7 @@ IF COL_LENGTH(N'dbo.TblTree', N'CheckOutDate') IS NULL ALTER TABLE [dbo].[TblTre
 IF COL_LENGTH(N'dbo.TblTree', N'ChShowInAllTreeCost') IS NULL ALTER TABLE [dbo].[TblTree] ADD [ChShowInAllTreeCost] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'ContCode') IS NULL ALTER TABLE [dbo].[TblTree] ADD [ContCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'Del') IS NULL ALTER TABLE [dbo].[TblTree] ADD [Del] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTree', N'DisplayName') IS NULL ALTER TABLE [dbo].[TblTree] ADD [DisplayName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblTree] ADD [DocumentClassification] tinyint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'EditDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblTree', N'EditTime') IS NULL ALTER TABLE [dbo].[TblTree] ADD [EditTime] time NULL
@@ -6482,7 +6658,9 @@ IF COL_LENGTH(N'dbo.TblTree', N'MarbleWasteExpenseTreeID') IS NULL ALTER TABLE [
 IF COL_LENGTH(N'dbo.TblTree', N'MelsavelFirstDa') IS NULL ALTER TABLE [dbo].[TblTree] ADD [MelsavelFirstDa] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'MelsavelFirstMa') IS NULL ALTER TABLE [dbo].[TblTree] ADD [MelsavelFirstMa] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'MobileNo') IS NULL ALTER TABLE [dbo].[TblTree] ADD [MobileNo] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTree', N'Name') IS NULL ALTER TABLE [dbo].[TblTree] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'ParentID') IS NULL ALTER TABLE [dbo].[TblTree] ADD [ParentID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTree', N'PayrollGroup') IS NULL ALTER TABLE [dbo].[TblTree] ADD [PayrollGroup] nvarchar(100) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'RealCheckOutDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [RealCheckOutDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblTree', N'RoomStatus') IS NULL ALTER TABLE [dbo].[TblTree] ADD [RoomStatus] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [SaveDate] date NULL
@@ -6516,6 +6694,7 @@ IF OBJECT_ID(N'dbo.TblTreeCost', N'U') IS NULL CREATE TABLE [dbo].[TblTreeCost] 
     [Del] int NULL DEFAULT 0,
     [HideTreeCost] bit NULL DEFAULT 0,
     [MobileNo] nvarchar(250) NULL,
+    [Name] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -6524,6 +6703,7 @@ IF OBJECT_ID(N'dbo.TblTreeCost', N'U') IS NULL CREATE TABLE [dbo].[TblTreeCost] 
     [TreeGroup] nvarchar(250) NULL,
     [TreeID] bigint NULL DEFAULT 0,
     [TreeLevel] bigint NULL DEFAULT 0,
+    [TreeMelsavel] decimal(18,3) NULL DEFAULT 0,
     [TreeName] nvarchar(250) NULL,
     [TreeNote] nvarchar(max) NULL,
     [TreeNum] nvarchar(250) NULL,
@@ -6533,6 +6713,7 @@ IF OBJECT_ID(N'dbo.TblTreeCost', N'U') IS NULL CREATE TABLE [dbo].[TblTreeCost] 
 IF COL_LENGTH(N'dbo.TblTreeCost', N'Del') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeCost', N'HideTreeCost') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [HideTreeCost] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeCost', N'MobileNo') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [MobileNo] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTreeCost', N'Name') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -6541,6 +6722,7 @@ IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeCostNo') IS NULL ALTER TABLE [dbo].[TblT
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeGroup') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeGroup] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeID') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeLevel') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeLevel] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeMelsavel') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeMelsavel] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeName') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeNote') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeNum') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeNum] nvarchar(250) NULL
@@ -6656,16 +6838,30 @@ IF COL_LENGTH(N'dbo.TblTreeStatic', N'TreeID_TotalShra') IS NULL ALTER TABLE [db
 --[TblUnity]
 IF OBJECT_ID(N'dbo.TblUnity', N'U') IS NULL CREATE TABLE [dbo].[TblUnity] (
     [UnitID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Aladad] decimal(18,3) NULL DEFAULT 0,
     [DocumentDateTaslem] datetime NULL,
+    [DocumentNo] nvarchar(200) NULL,
     [EstehqaqDate] datetime NULL,
+    [IsDefault] bit NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
+    [ItemMelsavel] decimal(18,3) NULL DEFAULT 0,
+    [Position] nvarchar(250) NULL,
+    [Price] decimal(18,3) NULL DEFAULT 0,
+    [QaidID] bigint NULL DEFAULT 0,
     [UnitDefult] decimal(18,3) NULL DEFAULT 0,
     [UnitKmia] decimal(18,3) NULL DEFAULT 0,
     [UnitName] nvarchar(max) NULL,
     [UnitSar] decimal(18,3) NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblUnity', N'Aladad') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [Aladad] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'DocumentDateTaslem') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [DocumentDateTaslem] datetime NULL
+IF COL_LENGTH(N'dbo.TblUnity', N'DocumentNo') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [DocumentNo] nvarchar(200) NULL
 IF COL_LENGTH(N'dbo.TblUnity', N'EstehqaqDate') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [EstehqaqDate] datetime NULL
+IF COL_LENGTH(N'dbo.TblUnity', N'IsDefault') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [IsDefault] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'ItemID') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [ItemID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblUnity', N'ItemMelsavel') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [ItemMelsavel] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblUnity', N'Position') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [Position] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblUnity', N'Price') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [Price] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblUnity', N'QaidID') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [QaidID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'UnitDefult') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitDefult] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'UnitKmia') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitKmia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'UnitName') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitName] nvarchar(max) NULL
@@ -6676,6 +6872,7 @@ IF OBJECT_ID(N'dbo.TblUser', N'U') IS NULL CREATE TABLE [dbo].[TblUser] (
     [UserNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AlkhasmNisba] nvarchar(250) NULL,
     [AlkhasmType] int NULL DEFAULT 0,
+    [Allowed] bit NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CardKhazenaID] bigint NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
@@ -6693,9 +6890,11 @@ IF OBJECT_ID(N'dbo.TblUser', N'U') IS NULL CREATE TABLE [dbo].[TblUser] (
     [TreeCostID] bigint NULL DEFAULT 0,
     [UserName] nvarchar(250) NULL,
     [UserPassword] nvarchar(250) NULL,
+    [UserSarType] bigint NULL DEFAULT 0,
     [UserSingPath] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblUser', N'AlkhasmNisba') IS NULL ALTER TABLE [dbo].[TblUser] ADD [AlkhasmNisba] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblUser', N'AlkhasmType') IS NULL ALTER TABLE [dbo].[TblUser] ADD [AlkhasmType] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblUser', N'Allowed') IS NULL ALTER TABLE [dbo].[TblUser] ADD [Allowed] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'BranchID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'CardKhazenaID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [CardKhazenaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'DocNo') IS NULL ALTER TABLE [dbo].[TblUser] ADD [DocNo] bigint NULL DEFAULT 0
@@ -6713,6 +6912,7 @@ IF COL_LENGTH(N'dbo.TblUser', N'StoreID') IS NULL ALTER TABLE [dbo].[TblUser] AD
 IF COL_LENGTH(N'dbo.TblUser', N'TreeCostID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [TreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'UserName') IS NULL ALTER TABLE [dbo].[TblUser] ADD [UserName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblUser', N'UserPassword') IS NULL ALTER TABLE [dbo].[TblUser] ADD [UserPassword] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblUser', N'UserSarType') IS NULL ALTER TABLE [dbo].[TblUser] ADD [UserSarType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'UserSingPath') IS NULL ALTER TABLE [dbo].[TblUser] ADD [UserSingPath] nvarchar(250) NULL
 
 --[TblUserActiveSession]
@@ -6841,6 +7041,7 @@ IF OBJECT_ID(N'dbo.TblVelratoBranchOutbox', N'U') IS NULL CREATE TABLE [dbo].[Tb
     [Reason] varchar(40) NULL,
     [Ref] varchar(24) NULL,
     [SendState] nvarchar(250) NULL,
+    [Seq] bigint NULL DEFAULT 0,
     [State] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'BuiltChangeNo') IS NULL ALTER TABLE [dbo].[TblVelratoBranchOutbox] ADD [BuiltChangeNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'ChangeNo') IS NULL ALTER TABLE [dbo].[TblVelratoBranchOutbox] ADD [ChangeNo] bigint NULL DEFAULT 0
@@ -6854,6 +7055,7 @@ IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'ReadyUtc') IS NULL ALTER TABLE [d
 IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'Reason') IS NULL ALTER TABLE [dbo].[TblVelratoBranchOutbox] ADD [Reason] varchar(40) NULL
 IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'Ref') IS NULL ALTER TABLE [dbo].[TblVelratoBranchOutbox] ADD [Ref] varchar(24) NULL
 IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'SendState') IS NULL ALTER TABLE [dbo].[TblVelratoBranchOutbox] ADD [SendState] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'Seq') IS NULL ALTER TABLE [dbo].[TblVelratoBranchOutbox] ADD [Seq] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'State') IS NULL ALTER TABLE [dbo].[TblVelratoBranchOutbox] ADD [State] nvarchar(250) NULL
 
 --[TblVelratoBranchSeedState]
@@ -6881,11 +7083,13 @@ IF OBJECT_ID(N'dbo.TblVelratoBranchSeedTouch', N'U') IS NULL CREATE TABLE [dbo].
     [Action] char(1) NULL,
     [BeforePrint] char(64) NULL,
     [Family] nvarchar(250) NULL,
-    [HeaderKey] bigint NULL DEFAULT 0)
+    [HeaderKey] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblVelratoBranchSeedTouch', N'Action') IS NULL ALTER TABLE [dbo].[TblVelratoBranchSeedTouch] ADD [Action] char(1) NULL
 IF COL_LENGTH(N'dbo.TblVelratoBranchSeedTouch', N'BeforePrint') IS NULL ALTER TABLE [dbo].[TblVelratoBranchSeedTouch] ADD [BeforePrint] char(64) NULL
 IF COL_LENGTH(N'dbo.TblVelratoBranchSeedTouch', N'Family') IS NULL ALTER TABLE [dbo].[TblVelratoBranchSeedTouch] ADD [Family] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoBranchSeedTouch', N'HeaderKey') IS NULL ALTER TABLE [dbo].[TblVelratoBranchSeedTouch] ADD [HeaderKey] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblVelratoBranchSeedTouch', N'UserNo') IS NULL ALTER TABLE [dbo].[TblVelratoBranchSeedTouch] ADD [UserNo] bigint NULL DEFAULT 0
 
 --[TblVelratoBranchServer]
 IF OBJECT_ID(N'dbo.TblVelratoBranchServer', N'U') IS NULL CREATE TABLE [dbo].[TblVelratoBranchServer] (
@@ -7124,6 +7328,7 @@ IF OBJECT_ID(N'dbo.TblWhatsAppAutomationRule', N'U') IS NULL CREATE TABLE [dbo].
     [IsEnabled] bit NULL DEFAULT 0,
     [RuleCode] nvarchar(250) NULL,
     [TemplateCode] nvarchar(250) NULL,
+    [TemplateId] bigint NULL DEFAULT 0,
     [TriggerCode] nvarchar(250) NULL,
     [UpdatedAtUtc] datetime NULL,
     [UpdatedByUser] nvarchar(250) NULL)
@@ -7131,6 +7336,7 @@ IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'CreatedByUser') IS NULL ALTER 
 IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'IsEnabled') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [IsEnabled] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'RuleCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [RuleCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'TemplateCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [TemplateCode] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'TemplateId') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [TemplateId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'TriggerCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [TriggerCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'UpdatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [UpdatedAtUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'UpdatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [UpdatedByUser] nvarchar(250) NULL

@@ -178,6 +178,7 @@ CREATE TABLE [dbo].[TblBranch] (
     [HideBranch] bit NULL DEFAULT 0,
     [InterBranchTreeID] bigint NULL DEFAULT 0,
     [IsMainBranch] bit NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0
@@ -454,12 +455,15 @@ GO
 CREATE TABLE [dbo].[TblCurrency] (
     [CurrID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [CurrCost] decimal(18,3) NULL DEFAULT 0,
+    [Currda] decimal(18,3) NULL DEFAULT 0,
     [Currency] nvarchar(250) NULL,
+    [Currma] decimal(18,3) NULL DEFAULT 0,
     [CurrMelsavel] nvarchar(250) NULL,
     [CurrName] nvarchar(250) NULL,
     [CurrNo] bigint NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
     [Sheet_EsalCurrID] bigint NULL DEFAULT 0
 )
 GO
@@ -539,6 +543,7 @@ GO
 
 CREATE TABLE [dbo].[TblDoctorEncounter] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AmendmentReason] nvarchar(max) NULL,
     [AssessmentSummary] nvarchar(250) NULL,
     [ChiefComplaint] nvarchar(250) NULL,
     [CompletedDate] date NULL,
@@ -558,6 +563,7 @@ CREATE TABLE [dbo].[TblDoctorEncounter] (
     [EncounterTime] datetime NULL,
     [EncounterType] nvarchar(250) NULL,
     [EnterNo] bigint NULL DEFAULT 0,
+    [EpisodeID] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [FollowUpDate] datetime NULL,
     [IsCompleted] bit NULL DEFAULT 0,
@@ -602,11 +608,26 @@ GO
 
 CREATE TABLE [dbo].[TblDoctorEncounterDiagnosis] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AddToProblemList] nvarchar(250) NULL,
+    [BodySite] nvarchar(250) NULL,
+    [ClinicalStatus] nvarchar(250) NULL,
+    [CodeDisplay] nvarchar(250) NULL,
+    [CodeSystem] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
+    [DiagnosisCode] nvarchar(250) NULL,
     [DiagnosisText] nvarchar(max) NULL,
+    [DiagnosisType] bigint NULL DEFAULT 0,
     [EncounterID] bigint NULL DEFAULT 0,
     [IsPrimary] bit NULL DEFAULT 0,
-    [SequenceNo] bigint NULL DEFAULT 0
+    [Laterality] nvarchar(250) NULL,
+    [Notes] nvarchar(max) NULL,
+    [OnsetDate] datetime NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SequenceNo] bigint NULL DEFAULT 0,
+    [Severity] varchar(20) NULL,
+    [VerificationStatus] nvarchar(250) NULL
 )
 GO
 
@@ -636,6 +657,7 @@ GO
 
 CREATE TABLE [dbo].[TblDocType] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
     [DocType] bigint NULL DEFAULT 0
 )
 GO
@@ -768,6 +790,7 @@ CREATE TABLE [dbo].[TblEsal] (
     [EsalPrinted] nvarchar(250) NULL,
     [EsalSarfTypeWelvezoDriver] decimal(18,3) NULL DEFAULT 0,
     [EsalSarfWelvezoDriver] decimal(18,3) NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
     [FatoraID] bigint NULL DEFAULT 0,
     [FatoraMasrofID] bigint NULL DEFAULT 0,
     [FatoraType] bigint NULL DEFAULT 0,
@@ -878,6 +901,7 @@ CREATE TABLE [dbo].[TblFatora] (
     [EstelamType] bigint NULL DEFAULT 0,
     [ExpectedDate] datetime NULL,
     [ExpenseAllocationMode] bigint NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
     [FatoraAlbaqy] decimal(18,3) NULL DEFAULT 0,
     [FatoraAlkhasm] decimal(18,3) NULL DEFAULT 0,
     [FatoraAlmadfo] decimal(18,3) NULL DEFAULT 0,
@@ -909,6 +933,7 @@ CREATE TABLE [dbo].[TblFatora] (
     [HasMarbleDetails] bit NULL DEFAULT 0,
     [KeyId] bigint NULL DEFAULT 0,
     [ManufacturingBatchVersion] decimal(18,3) NULL DEFAULT 0,
+    [Net] decimal(18,3) NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [OfflineRef] nvarchar(250) NULL,
     [OrderClosedBy] nvarchar(250) NULL,
@@ -925,11 +950,13 @@ CREATE TABLE [dbo].[TblFatora] (
     [SaveTime] time NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [Sheet] nvarchar(250) NULL,
+    [SheetID] bigint NULL DEFAULT 0,
     [ShiftID] bigint NULL DEFAULT 0,
     [ShippingComID] bigint NULL DEFAULT 0,
     [SourcePrescriptionID] bigint NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0,
     [ToStoreID] bigint NULL DEFAULT 0,
+    [Total] decimal(18,3) NULL DEFAULT 0,
     [ToTreeCostID] bigint NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0,
@@ -937,6 +964,7 @@ CREATE TABLE [dbo].[TblFatora] (
     [TreeID_Card] bigint NULL DEFAULT 0,
     [TreeID_Khazena] bigint NULL DEFAULT 0,
     [TreeID_Mandob] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0,
     [VarianceAwaiting] nvarchar(250) NULL
 )
 GO
@@ -982,6 +1010,7 @@ CREATE TABLE [dbo].[TblFatoraHaraka] (
     [Almadfo] decimal(18,3) NULL DEFAULT 0,
     [AltahmelQema] decimal(18,3) NULL DEFAULT 0,
     [Altol] decimal(18,3) NULL DEFAULT 0,
+    [BarcodeID] bit NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CarIDNo] nvarchar(250) NULL,
     [CostAllocationPercent] decimal(18,3) NULL DEFAULT 0,
@@ -993,6 +1022,9 @@ CREATE TABLE [dbo].[TblFatoraHaraka] (
     [CysarexBarcodeID] decimal(18,3) NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
+    [DocumentWait] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
     [EiadaNo] bigint NULL DEFAULT 0,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
     [ExpectedDate] datetime NULL,
@@ -1030,8 +1062,10 @@ CREATE TABLE [dbo].[TblFatoraHaraka] (
     [Printed] int NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
     [ProjectItemID] bigint NULL DEFAULT 0,
+    [QaidID] bigint NULL DEFAULT 0,
     [RecNote] nvarchar(max) NULL,
     [Sar] decimal(18,3) NULL DEFAULT 0,
+    [SaveUser] bigint NULL DEFAULT 0,
     [SilaLineOrder] bigint NULL DEFAULT 0,
     [SlahiaDate] date NULL,
     [StoreID] bigint NULL DEFAULT 0,
@@ -1079,6 +1113,7 @@ CREATE TABLE [dbo].[TblFinancialTxn] (
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
     [FinancialTxnID] bigint NULL DEFAULT 0,
     [HeaderTreeCostID] bigint NULL DEFAULT 0,
     [HeaderTreeID] bigint NULL DEFAULT 0,
@@ -1136,6 +1171,7 @@ CREATE TABLE [dbo].[TblGarmetraAmal] (
     [OrderFatoraID] bigint NULL DEFAULT 0,
     [OrderSheetID] bigint NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
+    [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidID_GarmetraAmalClose] bigint NULL DEFAULT 0,
     [QaidID_GarmetraAmalCost] bigint NULL DEFAULT 0,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -1184,6 +1220,7 @@ CREATE TABLE [dbo].[TblGeneralArchiveFolder] (
 GO
 
 CREATE TABLE [dbo].[TblGroupAndSheet] (
+    [DocumentType] bigint NULL DEFAULT 0,
     [GroupNo] bigint NULL DEFAULT 0,
     [SheetID] bigint NULL DEFAULT 0
 )
@@ -1247,6 +1284,7 @@ CREATE TABLE [dbo].[TblInventoryEffectiveMovementLink] (
     [OriginDocumentType] bigint NULL DEFAULT 0,
     [OriginFatoraID] bigint NULL DEFAULT 0,
     [RecordedBy] nvarchar(250) NULL,
+    [SheetID] bigint NULL DEFAULT 0,
     [SourceDocumentType] bigint NULL DEFAULT 0,
     [SourceFatoraID] bigint NULL DEFAULT 0,
     [SourceJardSessionLineID] bigint NULL DEFAULT 0,
@@ -1322,6 +1360,7 @@ GO
 CREATE TABLE [dbo].[TblItem] (
     [ItemID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Attribute] nvarchar(250) NULL,
+    [Balance] decimal(18,3) NULL DEFAULT 0,
     [CarHajez] decimal(18,3) NULL DEFAULT 0,
     [CarHajezDate] datetime NULL,
     [CarHajezName] nvarchar(250) NULL,
@@ -1333,6 +1372,7 @@ CREATE TABLE [dbo].[TblItem] (
     [CarStoreDate] datetime NULL,
     [CarStoreName] nvarchar(250) NULL,
     [CarYearMade] nvarchar(250) NULL,
+    [CategoryID] bigint NULL DEFAULT 0,
     [CollapsedName] nvarchar(250) NULL,
     [DefultItemBarcode] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
@@ -1349,6 +1389,7 @@ CREATE TABLE [dbo].[TblItem] (
     [IsMorajaa] bit NULL DEFAULT 0,
     [IsRoom] bit NULL DEFAULT 0,
     [ItemAlwasf] nvarchar(max) NULL,
+    [ItemBarcode] nvarchar(250) NULL,
     [ItemBarPrinter] nvarchar(250) NULL,
     [ItemCost] decimal(21,6) NULL DEFAULT 0,
     [ItemCurrID] bigint NULL DEFAULT 0,
@@ -1387,6 +1428,7 @@ CREATE TABLE [dbo].[TblItem] (
     [MontajColor3] nvarchar(250) NULL,
     [MontajColor4] nvarchar(250) NULL,
     [MontajColor5] nvarchar(250) NULL,
+    [Name] nvarchar(250) NULL,
     [RoomCareType] bigint NULL DEFAULT 0,
     [RoomCount] bigint NULL DEFAULT 0,
     [RoomFloor] nvarchar(250) NULL,
@@ -1394,7 +1436,11 @@ CREATE TABLE [dbo].[TblItem] (
     [RoomStatus] decimal(18,3) NULL DEFAULT 0,
     [RoomType] bigint NULL DEFAULT 0,
     [SmartDeviceID] bigint NULL DEFAULT 0,
-    [Stock] nvarchar(250) NULL
+    [SortOrder] int NULL DEFAULT 0,
+    [Stock] nvarchar(250) NULL,
+    [TreeID] bigint NULL DEFAULT 0,
+    [UnitID] bigint NULL DEFAULT 0,
+    [Value] decimal(18,3) NULL DEFAULT 0
 )
 GO
 
@@ -1485,6 +1531,7 @@ CREATE TABLE [dbo].[TblKhedma] (
     [PayMethod] nvarchar(250) NULL,
     [Prescription] nvarchar(250) NULL,
     [QaidID] bigint NULL DEFAULT 0,
+    [RequestedDate] datetime NULL,
     [RoomChargeEnterNo] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -1599,11 +1646,13 @@ CREATE TABLE [dbo].[TblLabExternalRequest] (
     [EiadaNo] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [PostedQaidID] bigint NULL DEFAULT 0,
+    [RequestedDate] datetime NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [Sex] nvarchar(250) NULL,
     [SickNo] bigint NULL DEFAULT 0,
+    [SourceEncounterID] bigint NULL DEFAULT 0,
     [SupplierTreeID] bigint NULL DEFAULT 0
 )
 GO
@@ -1653,7 +1702,8 @@ CREATE TABLE [dbo].[TblLabNormalValue] (
     [EiadaNo] bigint NULL DEFAULT 0,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
-    [LabMahlolNo] bigint NULL DEFAULT 0
+    [LabMahlolNo] bigint NULL DEFAULT 0,
+    [LabNormalValue] decimal(18,3) NULL DEFAULT 0
 )
 GO
 
@@ -1839,15 +1889,19 @@ CREATE TABLE [dbo].[TblLabResultTemplateField] (
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [EiadaName] nvarchar(250) NULL,
+    [ExamNo] bigint NULL DEFAULT 0,
     [FieldKey] nvarchar(250) NULL,
     [FieldKind] nvarchar(250) NULL,
     [FieldLabel] nvarchar(250) NULL,
     [GroupName] nvarchar(250) NULL,
     [IsRequired] bit NULL DEFAULT 0,
+    [ItemCode] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [TemplateID] bigint NULL DEFAULT 0,
+    [TemplateTitle] nvarchar(250) NULL,
     [UnitLabel] nvarchar(250) NULL
 )
 GO
@@ -2053,6 +2107,7 @@ CREATE TABLE [dbo].[TblManufacturingBatchContribution] (
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [OutputLineID] bigint NULL DEFAULT 0,
+    [Quantity] decimal(18,3) NULL DEFAULT 0,
     [RawLineID] bigint NULL DEFAULT 0,
     [RecipeLineID] bigint NULL DEFAULT 0
 )
@@ -2174,6 +2229,9 @@ CREATE TABLE [dbo].[TblMarbleCutWage] (
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [GroupID] bigint NULL DEFAULT 0,
     [ItemNisbaID] bigint NULL DEFAULT 0,
@@ -2181,6 +2239,7 @@ CREATE TABLE [dbo].[TblMarbleCutWage] (
     [NetMaterialCurrency] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
     [TechnicianName] nvarchar(250) NULL,
     [TechnicianTreeID] bigint NULL DEFAULT 0,
     [WageBase] decimal(18,3) NULL DEFAULT 0,
@@ -2241,6 +2300,7 @@ CREATE TABLE [dbo].[TblMarbleGroup] (
 GO
 
 CREATE TABLE [dbo].[TblMarbleOperation] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Category] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
@@ -2251,9 +2311,11 @@ CREATE TABLE [dbo].[TblMarbleOperation] (
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [FatoraHarakaID] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [GroupID] bigint NULL DEFAULT 0,
     [InvoiceLineID] bigint NULL DEFAULT 0,
+    [ItemNisbaID] bigint NULL DEFAULT 0,
     [ManualSalesQuantity] decimal(18,3) NULL DEFAULT 0,
     [ManualWageQuantity] decimal(18,3) NULL DEFAULT 0,
     [NetServiceCurrency] decimal(18,3) NULL DEFAULT 0,
@@ -2520,6 +2582,7 @@ CREATE TABLE [dbo].[TblMedicalSpecialtyModule] (
 GO
 
 CREATE TABLE [dbo].[TblMedicalTextTemplate] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
@@ -2704,7 +2767,11 @@ CREATE TABLE [dbo].[TblPatientProblemList] (
     [CurrentTreatment] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [Notes] nvarchar(max) NULL,
+    [OnsetDate] datetime NULL,
     [ProblemName] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
     [Severity] varchar(20) NULL,
     [SickNo] bigint NULL DEFAULT 0,
     [Status] nvarchar(250) NULL
@@ -2739,6 +2806,7 @@ CREATE TABLE [dbo].[TblPresFrquency] (
 GO
 
 CREATE TABLE [dbo].[TblPresName] (
+    [Del] int NULL DEFAULT 0,
     [MedicationId] bigint NULL DEFAULT 0,
     [MedicationName] nvarchar(250) NULL
 )
@@ -3001,6 +3069,7 @@ CREATE TABLE [dbo].[TblProject] (
     [EditUser] bigint NULL DEFAULT 0,
     [EstimatedCost] decimal(18,3) NULL DEFAULT 0,
     [HideProject] bit NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
     [ProjectDetails] nvarchar(max) NULL,
     [ProjectName] nvarchar(250) NULL,
     [ProjectNo] bigint NULL DEFAULT 0,
@@ -3022,6 +3091,7 @@ CREATE TABLE [dbo].[TblProjectItem] (
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [HideItem] bit NULL DEFAULT 0,
+    [ItemCount] int NULL DEFAULT 0,
     [ItemName] nvarchar(max) NULL,
     [ItemNo] nvarchar(250) NULL,
     [LastAlertThreshold] decimal(18,3) NULL DEFAULT 0,
@@ -3069,6 +3139,7 @@ GO
 
 CREATE TABLE [dbo].[TblQaid] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Amount] decimal(18,3) NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [Curr] nvarchar(250) NULL,
     [CurrCost] decimal(18,3) NULL DEFAULT 0,
@@ -3086,6 +3157,7 @@ CREATE TABLE [dbo].[TblQaid] (
     [EnterNo] bigint NULL DEFAULT 0,
     [GarmetraAmalHarakaType] bigint NULL DEFAULT 0,
     [GarmetraAmalID] bigint NULL DEFAULT 0,
+    [LineCount] bigint NULL DEFAULT 0,
     [LineDate] datetime NULL,
     [ma] decimal(18,3) NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
@@ -3118,6 +3190,7 @@ CREATE TABLE [dbo].[TblQaidNo] (
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
     [IsQaidFirst] bit NULL DEFAULT 0,
     [IsQaidLast] bigint NULL DEFAULT 0,
     [KeyId] bigint NULL DEFAULT 0,
@@ -3618,8 +3691,11 @@ CREATE TABLE [dbo].[TblSheet] (
     [IsMainBranch] bit NULL DEFAULT 0,
     [IsQaidFirst] bit NULL DEFAULT 0,
     [KhazenaID] bigint NULL DEFAULT 0,
+    [KmiaPay] decimal(18,3) NULL DEFAULT 0,
+    [KmiaShra] decimal(18,3) NULL DEFAULT 0,
     [LoanTo] nvarchar(250) NULL,
     [LoanUtc] datetime NULL,
+    [Name] nvarchar(250) NULL,
     [NewAfterSave] bit NULL DEFAULT 0,
     [NextNumber] bigint NULL DEFAULT 0,
     [NumberPadding] nvarchar(250) NULL,
@@ -3631,6 +3707,7 @@ CREATE TABLE [dbo].[TblSheet] (
     [OrderWorkflow] decimal(18,3) NULL DEFAULT 0,
     [Padding] nvarchar(250) NULL,
     [PaperType] bigint NULL DEFAULT 0,
+    [Prefix] nvarchar(250) NULL,
     [PrintAfterSave] bit NULL DEFAULT 0,
     [PrintFatoraDirect] bit NULL DEFAULT 0,
     [PrintFatoraTaslem] decimal(18,3) NULL DEFAULT 0,
@@ -3685,6 +3762,7 @@ CREATE TABLE [dbo].[TblSheet] (
 GO
 
 CREATE TABLE [dbo].[TblShippingCompany] (
+    [Del] int NULL DEFAULT 0,
     [ShippingComID] bigint NULL DEFAULT 0,
     [ShippingComName] nvarchar(250) NULL
 )
@@ -3750,6 +3828,7 @@ CREATE TABLE [dbo].[TblSilaBranchLocalCopy] (
     [MachineName] nvarchar(250) NULL,
     [ProgramVersion] nvarchar(250) NULL,
     [ReconcileDiff] int NULL DEFAULT 0,
+    [ReconcileText] nvarchar(max) NULL,
     [ReconcileUtc] datetime2(0) NULL,
     [RegisteredUtc] datetime2(0) NULL,
     [ServerName] nvarchar(250) NULL
@@ -3777,6 +3856,8 @@ CREATE TABLE [dbo].[TblStore] (
     [StoreID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [BranchID] bigint NULL DEFAULT 0,
     [FixedAssetID] bigint NULL DEFAULT 0,
+    [ItemID] bigint NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
     [NetPeriodBaseQuantity] decimal(18,3) NULL DEFAULT 0,
     [StoreName] nvarchar(250) NULL,
     [StoreTreeID] bigint NULL DEFAULT 0
@@ -3785,7 +3866,9 @@ GO
 
 CREATE TABLE [dbo].[TblStoreItem] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ItemCost] decimal(21,6) NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
+    [Qty] decimal(18,3) NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0,
     [StoreMelsavel] decimal(18,3) NULL DEFAULT 0
 )
@@ -3925,6 +4008,9 @@ CREATE TABLE [dbo].[TblTelegramBotUser] (
     [ChatId] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DisplayName] nvarchar(250) NULL,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
     [FirstSeenAt] datetime NULL,
     [LastLoginAt] datetime NULL,
     [SaveDate] date NULL,
@@ -4004,6 +4090,7 @@ CREATE TABLE [dbo].[TblTree] (
     [TreeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AccountClass] nvarchar(250) NULL,
     [AccountClassManual] nvarchar(250) NULL,
+    [Amount] decimal(18,3) NULL DEFAULT 0,
     [CarColor] nvarchar(250) NULL,
     [CarCountry] nvarchar(250) NULL,
     [CardParentOverrideID] bigint NULL DEFAULT 0,
@@ -4018,6 +4105,7 @@ CREATE TABLE [dbo].[TblTree] (
     [ChShowInAllTreeCost] bit NULL DEFAULT 0,
     [ContCode] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
+    [DisplayName] nvarchar(250) NULL,
     [DocumentClassification] tinyint NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time NULL,
@@ -4046,7 +4134,9 @@ CREATE TABLE [dbo].[TblTree] (
     [MelsavelFirstDa] decimal(18,3) NULL DEFAULT 0,
     [MelsavelFirstMa] decimal(18,3) NULL DEFAULT 0,
     [MobileNo] nvarchar(250) NULL,
+    [Name] nvarchar(250) NULL,
     [ParentID] bigint NULL DEFAULT 0,
+    [PayrollGroup] nvarchar(100) NULL,
     [RealCheckOutDate] datetime NULL,
     [RoomStatus] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
@@ -4081,6 +4171,7 @@ CREATE TABLE [dbo].[TblTreeCost] (
     [Del] int NULL DEFAULT 0,
     [HideTreeCost] bit NULL DEFAULT 0,
     [MobileNo] nvarchar(250) NULL,
+    [Name] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -4089,6 +4180,7 @@ CREATE TABLE [dbo].[TblTreeCost] (
     [TreeGroup] nvarchar(250) NULL,
     [TreeID] bigint NULL DEFAULT 0,
     [TreeLevel] bigint NULL DEFAULT 0,
+    [TreeMelsavel] decimal(18,3) NULL DEFAULT 0,
     [TreeName] nvarchar(250) NULL,
     [TreeNote] nvarchar(max) NULL,
     [TreeNum] nvarchar(250) NULL,
@@ -4158,9 +4250,16 @@ GO
 
 CREATE TABLE [dbo].[TblUnity] (
     [UnitID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Aladad] decimal(18,3) NULL DEFAULT 0,
     [DocumentDateTaslem] datetime NULL,
+    [DocumentNo] nvarchar(200) NULL,
     [EstehqaqDate] datetime NULL,
+    [IsDefault] bit NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
+    [ItemMelsavel] decimal(18,3) NULL DEFAULT 0,
+    [Position] nvarchar(250) NULL,
+    [Price] decimal(18,3) NULL DEFAULT 0,
+    [QaidID] bigint NULL DEFAULT 0,
     [UnitDefult] decimal(18,3) NULL DEFAULT 0,
     [UnitKmia] decimal(18,3) NULL DEFAULT 0,
     [UnitName] nvarchar(max) NULL,
@@ -4172,6 +4271,7 @@ CREATE TABLE [dbo].[TblUser] (
     [UserNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AlkhasmNisba] nvarchar(250) NULL,
     [AlkhasmType] int NULL DEFAULT 0,
+    [Allowed] bit NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CardKhazenaID] bigint NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
@@ -4189,6 +4289,7 @@ CREATE TABLE [dbo].[TblUser] (
     [TreeCostID] bigint NULL DEFAULT 0,
     [UserName] nvarchar(250) NULL,
     [UserPassword] nvarchar(250) NULL,
+    [UserSarType] bigint NULL DEFAULT 0,
     [UserSingPath] nvarchar(250) NULL
 )
 GO
@@ -4275,6 +4376,7 @@ CREATE TABLE [dbo].[TblVelratoBranchOutbox] (
     [Reason] varchar(40) NULL,
     [Ref] varchar(24) NULL,
     [SendState] nvarchar(250) NULL,
+    [Seq] bigint NULL DEFAULT 0,
     [State] nvarchar(250) NULL
 )
 GO
@@ -4296,7 +4398,8 @@ CREATE TABLE [dbo].[TblVelratoBranchSeedTouch] (
     [Action] char(1) NULL,
     [BeforePrint] char(64) NULL,
     [Family] nvarchar(250) NULL,
-    [HeaderKey] bigint NULL DEFAULT 0
+    [HeaderKey] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0
 )
 GO
 
@@ -4446,6 +4549,7 @@ CREATE TABLE [dbo].[TblWhatsAppAutomationRule] (
     [IsEnabled] bit NULL DEFAULT 0,
     [RuleCode] nvarchar(250) NULL,
     [TemplateCode] nvarchar(250) NULL,
+    [TemplateId] bigint NULL DEFAULT 0,
     [TriggerCode] nvarchar(250) NULL,
     [UpdatedAtUtc] datetime NULL,
     [UpdatedByUser] nvarchar(250) NULL
