@@ -6872,7 +6872,6 @@ IF OBJECT_ID(N'dbo.TblUser', N'U') IS NULL CREATE TABLE [dbo].[TblUser] (
     [UserNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AlkhasmNisba] nvarchar(250) NULL,
     [AlkhasmType] int NULL DEFAULT 0,
-    [Allowed] bit NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CardKhazenaID] bigint NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
@@ -6882,19 +6881,14 @@ IF OBJECT_ID(N'dbo.TblUser', N'U') IS NULL CREATE TABLE [dbo].[TblUser] (
     [IsShiftEmployee] int NULL DEFAULT 0,
     [KhazenaID] bigint NULL DEFAULT 0,
     [PaletteName] nvarchar(250) NULL,
-    [PrincipalID] bigint NULL DEFAULT 0,
-    [PrincipalType] bigint NULL DEFAULT 0,
-    [ResourceKey] nvarchar(250) NULL,
     [SkinName] nvarchar(250) NULL,
     [StoreID] bigint NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
     [UserName] nvarchar(250) NULL,
     [UserPassword] nvarchar(250) NULL,
-    [UserSarType] bigint NULL DEFAULT 0,
     [UserSingPath] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblUser', N'AlkhasmNisba') IS NULL ALTER TABLE [dbo].[TblUser] ADD [AlkhasmNisba] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblUser', N'AlkhasmType') IS NULL ALTER TABLE [dbo].[TblUser] ADD [AlkhasmType] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblUser', N'Allowed') IS NULL ALTER TABLE [dbo].[TblUser] ADD [Allowed] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'BranchID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'CardKhazenaID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [CardKhazenaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'DocNo') IS NULL ALTER TABLE [dbo].[TblUser] ADD [DocNo] bigint NULL DEFAULT 0
@@ -6904,15 +6898,11 @@ IF COL_LENGTH(N'dbo.TblUser', N'IsDoctor') IS NULL ALTER TABLE [dbo].[TblUser] A
 IF COL_LENGTH(N'dbo.TblUser', N'IsShiftEmployee') IS NULL ALTER TABLE [dbo].[TblUser] ADD [IsShiftEmployee] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'KhazenaID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [KhazenaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'PaletteName') IS NULL ALTER TABLE [dbo].[TblUser] ADD [PaletteName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblUser', N'PrincipalID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [PrincipalID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblUser', N'PrincipalType') IS NULL ALTER TABLE [dbo].[TblUser] ADD [PrincipalType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblUser', N'ResourceKey') IS NULL ALTER TABLE [dbo].[TblUser] ADD [ResourceKey] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblUser', N'SkinName') IS NULL ALTER TABLE [dbo].[TblUser] ADD [SkinName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblUser', N'StoreID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [StoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'TreeCostID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [TreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'UserName') IS NULL ALTER TABLE [dbo].[TblUser] ADD [UserName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblUser', N'UserPassword') IS NULL ALTER TABLE [dbo].[TblUser] ADD [UserPassword] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblUser', N'UserSarType') IS NULL ALTER TABLE [dbo].[TblUser] ADD [UserSarType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'UserSingPath') IS NULL ALTER TABLE [dbo].[TblUser] ADD [UserSingPath] nvarchar(250) NULL
 
 --[TblUserActiveSession]

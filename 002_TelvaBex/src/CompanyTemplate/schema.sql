@@ -4271,7 +4271,6 @@ CREATE TABLE [dbo].[TblUser] (
     [UserNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AlkhasmNisba] nvarchar(250) NULL,
     [AlkhasmType] int NULL DEFAULT 0,
-    [Allowed] bit NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CardKhazenaID] bigint NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
@@ -4281,15 +4280,11 @@ CREATE TABLE [dbo].[TblUser] (
     [IsShiftEmployee] int NULL DEFAULT 0,
     [KhazenaID] bigint NULL DEFAULT 0,
     [PaletteName] nvarchar(250) NULL,
-    [PrincipalID] bigint NULL DEFAULT 0,
-    [PrincipalType] bigint NULL DEFAULT 0,
-    [ResourceKey] nvarchar(250) NULL,
     [SkinName] nvarchar(250) NULL,
     [StoreID] bigint NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
     [UserName] nvarchar(250) NULL,
     [UserPassword] nvarchar(250) NULL,
-    [UserSarType] bigint NULL DEFAULT 0,
     [UserSingPath] nvarchar(250) NULL
 )
 GO
