@@ -223,8 +223,8 @@ IF OBJECT_ID(N'dbo.TblBarcode', N'U') IS NULL CREATE TABLE [dbo].[TblBarcode] (
     [Alertefa] decimal(18,3) NULL DEFAULT 0,
     [Alhozma] nvarchar(250) NULL,
     [Altol] decimal(18,3) NULL DEFAULT 0,
-    [BarcodeSale] bit NULL DEFAULT 0,
-    [BarcodeUnitID] bit NULL DEFAULT 0,
+    [BarcodeSale] decimal(18,3) NULL DEFAULT 0,
+    [BarcodeUnitID] bigint NULL DEFAULT 0,
     [ItemBarcode] nvarchar(250) NULL,
     [ItemID] bigint NULL DEFAULT 0,
     [SubPackCode] nvarchar(250) NULL)
@@ -232,8 +232,8 @@ IF COL_LENGTH(N'dbo.TblBarcode', N'Alard') IS NULL ALTER TABLE [dbo].[TblBarcode
 IF COL_LENGTH(N'dbo.TblBarcode', N'Alertefa') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Alertefa] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBarcode', N'Alhozma') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Alhozma] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBarcode', N'Altol') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Altol] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblBarcode', N'BarcodeSale') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [BarcodeSale] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblBarcode', N'BarcodeUnitID') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [BarcodeUnitID] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblBarcode', N'BarcodeSale') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [BarcodeSale] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblBarcode', N'BarcodeUnitID') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [BarcodeUnitID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBarcode', N'ItemBarcode') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [ItemBarcode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBarcode', N'ItemID') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBarcode', N'SubPackCode') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [SubPackCode] nvarchar(250) NULL
@@ -241,12 +241,12 @@ IF COL_LENGTH(N'dbo.TblBarcode', N'SubPackCode') IS NULL ALTER TABLE [dbo].[TblB
 --[TblBarcodeCreator]
 IF OBJECT_ID(N'dbo.TblBarcodeCreator', N'U') IS NULL CREATE TABLE [dbo].[TblBarcodeCreator] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Barcode] bit NULL DEFAULT 0,
+    [Barcode] nvarchar(250) NULL,
     [ChHideSar] bit NULL DEFAULT 0,
     [Text1] nvarchar(max) NULL,
     [Text2] nvarchar(max) NULL,
     [Titel] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'Barcode') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [Barcode] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'Barcode') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [Barcode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'ChHideSar') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [ChHideSar] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'Text1') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [Text1] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'Text2') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [Text2] nvarchar(max) NULL
@@ -478,7 +478,7 @@ IF OBJECT_ID(N'dbo.TblCrmCase', N'U') IS NULL CREATE TABLE [dbo].[TblCrmCase] (
     [OwnerUser] nvarchar(250) NULL,
     [PartyId] bigint NULL DEFAULT 0,
     [Priority] bigint NULL DEFAULT 0,
-    [ReopenCount] bigint NULL DEFAULT 0,
+    [ReopenCount] int NULL DEFAULT 0,
     [Status] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblCrmCase', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [Archived] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCrmCase', N'CategoryId') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [CategoryId] bigint NULL DEFAULT 0
@@ -488,7 +488,7 @@ IF COL_LENGTH(N'dbo.TblCrmCase', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmCase]
 IF COL_LENGTH(N'dbo.TblCrmCase', N'OwnerUser') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [OwnerUser] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCrmCase', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [PartyId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmCase', N'Priority') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [Priority] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmCase', N'ReopenCount') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [ReopenCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCrmCase', N'ReopenCount') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [ReopenCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmCase', N'Status') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [Status] nvarchar(250) NULL
 
 --[TblCrmContact]
@@ -636,10 +636,10 @@ IF OBJECT_ID(N'dbo.TblCrmParty', N'U') IS NULL CREATE TABLE [dbo].[TblCrmParty] 
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Archived] nvarchar(250) NULL,
     [CreatedUtc] datetime2 NULL,
-    [CreditDays] bigint NULL DEFAULT 0,
+    [CreditDays] int NULL DEFAULT 0,
     [DueDate] datetime NULL,
-    [Lat] nvarchar(250) NULL,
-    [Lng] nvarchar(250) NULL,
+    [Lat] decimal(18,8) NULL DEFAULT 0,
+    [Lng] decimal(18,8) NULL DEFAULT 0,
     [LocationSource] nvarchar(250) NULL,
     [LocationUtc] datetime NULL,
     [Name] nvarchar(250) NULL,
@@ -651,10 +651,10 @@ IF OBJECT_ID(N'dbo.TblCrmParty', N'U') IS NULL CREATE TABLE [dbo].[TblCrmParty] 
     [TreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblCrmParty', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [Archived] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCrmParty', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'CreditDays') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [CreditDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCrmParty', N'CreditDays') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [CreditDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmParty', N'DueDate') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [DueDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'Lat') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [Lat] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'Lng') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [Lng] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblCrmParty', N'Lat') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [Lat] decimal(18,8) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCrmParty', N'Lng') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [Lng] decimal(18,8) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmParty', N'LocationSource') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [LocationSource] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCrmParty', N'LocationUtc') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [LocationUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblCrmParty', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [Name] nvarchar(250) NULL
@@ -681,15 +681,15 @@ IF COL_LENGTH(N'dbo.TblCrmPreference', N'Value') IS NULL ALTER TABLE [dbo].[TblC
 --[TblCrmSettings]
 IF OBJECT_ID(N'dbo.TblCrmSettings', N'U') IS NULL CREATE TABLE [dbo].[TblCrmSettings] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [DefaultCreditDays] bigint NULL DEFAULT 0,
+    [DefaultCreditDays] int NULL DEFAULT 0,
     [Enabled] nvarchar(250) NULL,
-    [StaleDealDays] bigint NULL DEFAULT 0,
+    [StaleDealDays] int NULL DEFAULT 0,
     [Version] nvarchar(250) NULL,
     [VisitMatchMeters] decimal(18,3) NULL DEFAULT 0,
     [VisitProofEnabled] bit NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmSettings', N'DefaultCreditDays') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [DefaultCreditDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCrmSettings', N'DefaultCreditDays') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [DefaultCreditDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmSettings', N'Enabled') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [Enabled] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmSettings', N'StaleDealDays') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [StaleDealDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCrmSettings', N'StaleDealDays') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [StaleDealDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmSettings', N'Version') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [Version] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCrmSettings', N'VisitMatchMeters') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [VisitMatchMeters] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmSettings', N'VisitProofEnabled') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [VisitProofEnabled] bit NULL DEFAULT 0
@@ -698,15 +698,15 @@ IF COL_LENGTH(N'dbo.TblCrmSettings', N'VisitProofEnabled') IS NULL ALTER TABLE [
 IF OBJECT_ID(N'dbo.TblCrmVisit', N'U') IS NULL CREATE TABLE [dbo].[TblCrmVisit] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ActivityId] bigint NULL DEFAULT 0,
-    [CheckInAccuracy] bit NULL DEFAULT 0,
-    [CheckInDenied] bit NULL DEFAULT 0,
-    [CheckInLat] bit NULL DEFAULT 0,
-    [CheckInLng] bit NULL DEFAULT 0,
-    [CheckInUtc] bit NULL DEFAULT 0,
-    [CheckOutAccuracy] bit NULL DEFAULT 0,
-    [CheckOutLat] bit NULL DEFAULT 0,
-    [CheckOutLng] bit NULL DEFAULT 0,
-    [CheckOutUtc] bit NULL DEFAULT 0,
+    [CheckInAccuracy] decimal(18,8) NULL DEFAULT 0,
+    [CheckInDenied] nvarchar(250) NULL,
+    [CheckInLat] decimal(18,8) NULL DEFAULT 0,
+    [CheckInLng] decimal(18,8) NULL DEFAULT 0,
+    [CheckInUtc] datetime NULL,
+    [CheckOutAccuracy] decimal(18,8) NULL DEFAULT 0,
+    [CheckOutLat] decimal(18,8) NULL DEFAULT 0,
+    [CheckOutLng] decimal(18,8) NULL DEFAULT 0,
+    [CheckOutUtc] datetime NULL,
     [DistanceMeters] decimal(18,3) NULL DEFAULT 0,
     [Notes] nvarchar(max) NULL,
     [PartyId] bigint NULL DEFAULT 0,
@@ -714,15 +714,15 @@ IF OBJECT_ID(N'dbo.TblCrmVisit', N'U') IS NULL CREATE TABLE [dbo].[TblCrmVisit] 
     [Source] nvarchar(250) NULL,
     [UserNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblCrmVisit', N'ActivityId') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [ActivityId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInAccuracy') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInAccuracy] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInDenied') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInDenied] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInLat') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInLat] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInLng') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInLng] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInUtc') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInUtc] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutAccuracy') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutAccuracy] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutLat') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutLat] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutLng') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutLng] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutUtc') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutUtc] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInAccuracy') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInAccuracy] decimal(18,8) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInDenied') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInDenied] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInLat') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInLat] decimal(18,8) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInLng') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInLng] decimal(18,8) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInUtc') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutAccuracy') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutAccuracy] decimal(18,8) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutLat') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutLat] decimal(18,8) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutLng') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutLng] decimal(18,8) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutUtc') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblCrmVisit', N'DistanceMeters') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [DistanceMeters] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmVisit', N'Notes') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [Notes] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblCrmVisit', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [PartyId] bigint NULL DEFAULT 0
@@ -1239,8 +1239,8 @@ IF OBJECT_ID(N'dbo.TblEsal', N'U') IS NULL CREATE TABLE [dbo].[TblEsal] (
     [CurrCost_ma] decimal(18,3) NULL DEFAULT 0,
     [CurrEsalAlkhasm] decimal(18,3) NULL DEFAULT 0,
     [CurrEsalAlQema] decimal(18,3) NULL DEFAULT 0,
-    [CurrEsalAlQema_da] nvarchar(250) NULL,
-    [CurrEsalAlQema_ma] nvarchar(250) NULL,
+    [CurrEsalAlQema_da] decimal(18,3) NULL DEFAULT 0,
+    [CurrEsalAlQema_ma] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
     [CurrID_da] bigint NULL DEFAULT 0,
     [CurrID_ma] bigint NULL DEFAULT 0,
@@ -1261,11 +1261,11 @@ IF OBJECT_ID(N'dbo.TblEsal', N'U') IS NULL CREATE TABLE [dbo].[TblEsal] (
     [EditUser] bigint NULL DEFAULT 0,
     [EsalAlkhasm] decimal(18,3) NULL DEFAULT 0,
     [EsalAlQema] decimal(18,3) NULL DEFAULT 0,
-    [EsalAlQema_da] nvarchar(250) NULL,
+    [EsalAlQema_da] decimal(18,3) NULL DEFAULT 0,
     [EsalAlQema_ma] decimal(18,3) NULL DEFAULT 0,
     [EsalID] bigint NULL DEFAULT 0,
     [EsalNote] nvarchar(max) NULL,
-    [EsalPrinted] nvarchar(250) NULL,
+    [EsalPrinted] int NULL DEFAULT 0,
     [EsalSarfTypeWelvezoDriver] decimal(18,3) NULL DEFAULT 0,
     [EsalSarfWelvezoDriver] decimal(18,3) NULL DEFAULT 0,
     [Family] nvarchar(250) NULL,
@@ -1305,8 +1305,8 @@ IF COL_LENGTH(N'dbo.TblEsal', N'CurrCost_da') IS NULL ALTER TABLE [dbo].[TblEsal
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrCost_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrCost_ma] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlkhasm') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlkhasm] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema_da] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema_ma] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema_da] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema_ma] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrID_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrID_da] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrID_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrID_ma] bigint NULL DEFAULT 0
@@ -1327,11 +1327,11 @@ IF COL_LENGTH(N'dbo.TblEsal', N'EditTime') IS NULL ALTER TABLE [dbo].[TblEsal] A
 IF COL_LENGTH(N'dbo.TblEsal', N'EditUser') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlkhasm') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlkhasm] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema_da] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema_da] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema_ma] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalNote') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalNote] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblEsal', N'EsalPrinted') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalPrinted] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblEsal', N'EsalPrinted') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalPrinted] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalSarfTypeWelvezoDriver') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalSarfTypeWelvezoDriver] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalSarfWelvezoDriver') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalSarfWelvezoDriver] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'Family') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [Family] nvarchar(250) NULL
@@ -1401,7 +1401,7 @@ IF OBJECT_ID(N'dbo.TblEwa', N'U') IS NULL CREATE TABLE [dbo].[TblEwa] (
     [ItemID] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [RoomChargeUnit] nvarchar(250) NULL,
-    [RoomInvoiceDays] bigint NULL DEFAULT 0,
+    [RoomInvoiceDays] int NULL DEFAULT 0,
     [RoomInvoiceDocumentType] bigint NULL DEFAULT 0,
     [RoomInvoiceID] bigint NULL DEFAULT 0,
     [RoomNo] nvarchar(250) NULL,
@@ -1429,7 +1429,7 @@ IF COL_LENGTH(N'dbo.TblEwa', N'FileExit') IS NULL ALTER TABLE [dbo].[TblEwa] ADD
 IF COL_LENGTH(N'dbo.TblEwa', N'ItemID') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEwa', N'Note') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblEwa', N'RoomChargeUnit') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomChargeUnit] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblEwa', N'RoomInvoiceDays') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomInvoiceDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEwa', N'RoomInvoiceDays') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomInvoiceDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEwa', N'RoomInvoiceDocumentType') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomInvoiceDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEwa', N'RoomInvoiceID') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomInvoiceID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEwa', N'RoomNo') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomNo] nvarchar(250) NULL
@@ -1443,8 +1443,8 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [BillState] bigint NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
-    [CheckInDate] bit NULL DEFAULT 0,
-    [CheckOutDate] bit NULL DEFAULT 0,
+    [CheckInDate] datetime NULL,
+    [CheckOutDate] datetime NULL,
     [CompanyID] bigint NULL DEFAULT 0,
     [CurrFatoraAlbaqy] decimal(18,3) NULL DEFAULT 0,
     [CurrFatoraAlkhasm] decimal(18,3) NULL DEFAULT 0,
@@ -1483,7 +1483,7 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [FatoraBusy] decimal(18,3) NULL DEFAULT 0,
     [FatoraBusyHost] nvarchar(250) NULL,
     [FatoraBusyUntil] datetime NULL,
-    [FatoraBusyUser] nvarchar(250) NULL,
+    [FatoraBusyUser] bigint NULL DEFAULT 0,
     [FatoraDetailsNote] nvarchar(max) NULL,
     [FatoraDocumentType] bigint NULL DEFAULT 0,
     [FatoraGarmetraDocumentType] bigint NULL DEFAULT 0,
@@ -1492,7 +1492,7 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [FatoraID] bigint NULL DEFAULT 0,
     [FatoraNote] nvarchar(max) NULL,
     [FatoraPayShraID] bigint NULL DEFAULT 0,
-    [FatoraPrinted] decimal(18,3) NULL DEFAULT 0,
+    [FatoraPrinted] int NULL DEFAULT 0,
     [FatoraTotal] decimal(18,3) NULL DEFAULT 0,
     [FatoraType] bigint NULL DEFAULT 0,
     [FinancialTxnID] bigint NULL DEFAULT 0,
@@ -1541,8 +1541,8 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [VarianceAwaiting] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblFatora', N'BillState') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [BillState] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'BranchID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [BranchID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'CheckInDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CheckInDate] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'CheckOutDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CheckOutDate] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'CheckInDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CheckInDate] datetime NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'CheckOutDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CheckOutDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'CompanyID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CompanyID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlbaqy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlbaqy] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlkhasm') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlkhasm] decimal(18,3) NULL DEFAULT 0
@@ -1581,7 +1581,7 @@ IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlsafy') IS NULL ALTER TABLE [dbo].[TblF
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusy] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusyHost') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusyHost] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusyUntil') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusyUntil] datetime NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusyUser') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusyUser] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusyUser') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusyUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraDetailsNote') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraDetailsNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraDocumentType') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraGarmetraDocumentType') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraGarmetraDocumentType] bigint NULL DEFAULT 0
@@ -1590,7 +1590,7 @@ IF COL_LENGTH(N'dbo.TblFatora', N'FatoraGridNote') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraNote') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraPayShraID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraPayShraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraPrinted') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraPrinted] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraPrinted') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraPrinted] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraTotal') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraTotal] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraType') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FinancialTxnID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FinancialTxnID] bigint NULL DEFAULT 0
@@ -1701,7 +1701,7 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [Almadfo] decimal(18,3) NULL DEFAULT 0,
     [AltahmelQema] decimal(18,3) NULL DEFAULT 0,
     [Altol] decimal(18,3) NULL DEFAULT 0,
-    [BarcodeID] bit NULL DEFAULT 0,
+    [BarcodeID] bigint NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CarIDNo] nvarchar(250) NULL,
     [CostAllocationPercent] decimal(18,3) NULL DEFAULT 0,
@@ -1710,7 +1710,7 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [CurrSar] decimal(18,3) NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
     [CysarexBarcode] nvarchar(250) NULL,
-    [CysarexBarcodeID] decimal(18,3) NULL DEFAULT 0,
+    [CysarexBarcodeID] bigint NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
     [DocumentWait] int NULL DEFAULT 0,
@@ -1777,7 +1777,7 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Alhozma') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Almadfo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Almadfo] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'AltahmelQema') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [AltahmelQema] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Altol') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Altol] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'BarcodeID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [BarcodeID] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'BarcodeID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [BarcodeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'BranchID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CarIDNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CarIDNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CostAllocationPercent') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CostAllocationPercent] decimal(18,3) NULL DEFAULT 0
@@ -1786,7 +1786,7 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CurrID') IS NULL ALTER TABLE [dbo].[TblF
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CurrSar') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CurrSar] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CurrSarf') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CurrSarf] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CysarexBarcode') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CysarexBarcode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CysarexBarcodeID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CysarexBarcodeID] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CysarexBarcodeID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CysarexBarcodeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'DocNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [DocNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'DocumentWait') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [DocumentWait] int NULL DEFAULT 0
@@ -1897,7 +1897,7 @@ IF OBJECT_ID(N'dbo.TblFinancialTxn', N'U') IS NULL CREATE TABLE [dbo].[TblFinanc
     [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidID] bigint NULL DEFAULT 0,
     [ReminderDate] datetime NULL,
-    [ReminderLeadMinutes] bigint NULL DEFAULT 0,
+    [ReminderLeadMinutes] int NULL DEFAULT 0,
     [ReminderNote] nvarchar(max) NULL,
     [ReminderOpenedDate] datetime NULL,
     [ReminderTime] datetime NULL,
@@ -1931,7 +1931,7 @@ IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ProjectID') IS NULL ALTER TABLE [dbo].[T
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ProjectItemID') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ProjectItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'QaidID') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [QaidID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderDate') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderLeadMinutes') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderLeadMinutes] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderLeadMinutes') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderLeadMinutes] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderNote') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderOpenedDate') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderOpenedDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderTime') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderTime] datetime NULL
@@ -2378,7 +2378,7 @@ IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [MontajColor5] nvarchar(250) NULL,
     [Name] nvarchar(250) NULL,
     [RoomCareType] bigint NULL DEFAULT 0,
-    [RoomCount] bigint NULL DEFAULT 0,
+    [RoomCount] int NULL DEFAULT 0,
     [RoomFloor] nvarchar(250) NULL,
     [RoomNo] nvarchar(250) NULL,
     [RoomStatus] decimal(18,3) NULL DEFAULT 0,
@@ -2460,7 +2460,7 @@ IF COL_LENGTH(N'dbo.TblItem', N'MontajColor4') IS NULL ALTER TABLE [dbo].[TblIte
 IF COL_LENGTH(N'dbo.TblItem', N'MontajColor5') IS NULL ALTER TABLE [dbo].[TblItem] ADD [MontajColor5] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'Name') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'RoomCareType') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomCareType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblItem', N'RoomCount') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'RoomCount') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'RoomFloor') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomFloor] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'RoomNo') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'RoomStatus') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomStatus] decimal(18,3) NULL DEFAULT 0
@@ -2925,8 +2925,8 @@ IF COL_LENGTH(N'dbo.TblLabNormalValue', N'LabNormalValue') IS NULL ALTER TABLE [
 --[TblLabProfileReference]
 IF OBJECT_ID(N'dbo.TblLabProfileReference', N'U') IS NULL CREATE TABLE [dbo].[TblLabProfileReference] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AgeFromDays] bigint NULL DEFAULT 0,
-    [AgeToDays] bigint NULL DEFAULT 0,
+    [AgeFromDays] int NULL DEFAULT 0,
+    [AgeToDays] int NULL DEFAULT 0,
     [CriticalHigh] nvarchar(250) NULL,
     [CriticalLow] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
@@ -2941,8 +2941,8 @@ IF OBJECT_ID(N'dbo.TblLabProfileReference', N'U') IS NULL CREATE TABLE [dbo].[Tb
     [SaveUser] bigint NULL DEFAULT 0,
     [Sex] nvarchar(250) NULL,
     [SourceNote] nvarchar(max) NULL)
-IF COL_LENGTH(N'dbo.TblLabProfileReference', N'AgeFromDays') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [AgeFromDays] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabProfileReference', N'AgeToDays') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [AgeToDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabProfileReference', N'AgeFromDays') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [AgeFromDays] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabProfileReference', N'AgeToDays') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [AgeToDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabProfileReference', N'CriticalHigh') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [CriticalHigh] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabProfileReference', N'CriticalLow') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [CriticalLow] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabProfileReference', N'Del') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [Del] int NULL DEFAULT 0
@@ -3837,7 +3837,7 @@ IF OBJECT_ID(N'dbo.TblMarbleDailyWage', N'U') IS NULL CREATE TABLE [dbo].[TblMar
     [AmountCurrency] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
-    [DayCount] bigint NULL DEFAULT 0,
+    [DayCount] int NULL DEFAULT 0,
     [DayRate] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [ExpenseTreeID] bigint NULL DEFAULT 0,
@@ -3856,7 +3856,7 @@ IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'AmountBase') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'AmountCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [AmountCurrency] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'CurrID') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [CurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'CurrSarf') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [CurrSarf] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'DayCount') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [DayCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'DayCount') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [DayCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'DayRate') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [DayRate] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'Del') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'ExpenseTreeID') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [ExpenseTreeID] bigint NULL DEFAULT 0
@@ -3887,12 +3887,12 @@ IF OBJECT_ID(N'dbo.TblMarbleGroup', N'U') IS NULL CREATE TABLE [dbo].[TblMarbleG
     [LengthCm] decimal(18,3) NULL DEFAULT 0,
     [MaterialLineID] bigint NULL DEFAULT 0,
     [ParcelReference] nvarchar(250) NULL,
-    [PieceCount] bigint NULL DEFAULT 0,
+    [PieceCount] int NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [SketchMarkup] nvarchar(250) NULL,
-    [SourceBarcodeID] decimal(18,3) NULL DEFAULT 0,
+    [SourceBarcodeID] bigint NULL DEFAULT 0,
     [ThicknessCm] nvarchar(250) NULL,
     [Version] nvarchar(250) NULL,
     [WidthCm] decimal(18,3) NULL DEFAULT 0)
@@ -3909,12 +3909,12 @@ IF COL_LENGTH(N'dbo.TblMarbleGroup', N'GroupID') IS NULL ALTER TABLE [dbo].[TblM
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'LengthCm') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [LengthCm] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'MaterialLineID') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [MaterialLineID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'ParcelReference') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [ParcelReference] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblMarbleGroup', N'PieceCount') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [PieceCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleGroup', N'PieceCount') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [PieceCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SketchMarkup') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SketchMarkup] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SourceBarcodeID') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SourceBarcodeID] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SourceBarcodeID') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SourceBarcodeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'ThicknessCm') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [ThicknessCm] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'Version') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [Version] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'WidthCm') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [WidthCm] decimal(18,3) NULL DEFAULT 0
@@ -4413,14 +4413,14 @@ IF OBJECT_ID(N'dbo.TblMedicalTextTemplate', N'U') IS NULL CREATE TABLE [dbo].[Tb
     [IsDoctorTemplate] bit NULL DEFAULT 0,
     [IsFavorite] bit NULL DEFAULT 0,
     [LastUseDate] datetime NULL,
-    [UseCount] bit NULL DEFAULT 0)
+    [UseCount] int NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'EditUser') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'IsDoctorTemplate') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [IsDoctorTemplate] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'IsFavorite') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [IsFavorite] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'LastUseDate') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [LastUseDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'UseCount') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [UseCount] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'UseCount') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [UseCount] int NULL DEFAULT 0
 
 --[TblNisba]
 IF OBJECT_ID(N'dbo.TblNisba', N'U') IS NULL CREATE TABLE [dbo].[TblNisba] (
@@ -4749,11 +4749,11 @@ IF OBJECT_ID(N'dbo.TblPresDuration', N'U') IS NULL CREATE TABLE [dbo].[TblPresDu
     [Del] int NULL DEFAULT 0,
     [Duration] nvarchar(250) NULL,
     [DurationCode] nvarchar(250) NULL,
-    [DurationDays] bigint NULL DEFAULT 0)
+    [DurationDays] int NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblPresDuration', N'Del') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresDuration', N'Duration') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [Duration] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPresDuration', N'DurationCode') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [DurationCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblPresDuration', N'DurationDays') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [DurationDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPresDuration', N'DurationDays') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [DurationDays] int NULL DEFAULT 0
 
 --[TblPresFrquency]
 IF OBJECT_ID(N'dbo.TblPresFrquency', N'U') IS NULL CREATE TABLE [dbo].[TblPresFrquency] (
@@ -4804,7 +4804,7 @@ IF OBJECT_ID(N'dbo.TblPresVisit', N'U') IS NULL CREATE TABLE [dbo].[TblPresVisit
     [MedicationId] bigint NULL DEFAULT 0,
     [MedicationName] nvarchar(250) NULL,
     [PrescriptionID] bigint NULL DEFAULT 0,
-    [PresDurationDays] bigint NULL DEFAULT 0,
+    [PresDurationDays] int NULL DEFAULT 0,
     [PresFrequencyCode] nvarchar(250) NULL,
     [PresItemID] bigint NULL DEFAULT 0,
     [PresLineKey] uniqueidentifier NULL,
@@ -4825,7 +4825,7 @@ IF COL_LENGTH(N'dbo.TblPresVisit', N'Frquency') IS NULL ALTER TABLE [dbo].[TblPr
 IF COL_LENGTH(N'dbo.TblPresVisit', N'MedicationId') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [MedicationId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresVisit', N'MedicationName') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [MedicationName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PrescriptionID') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PrescriptionID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblPresVisit', N'PresDurationDays') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresDurationDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPresVisit', N'PresDurationDays') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresDurationDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PresFrequencyCode') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresFrequencyCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PresItemID') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PresLineKey') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresLineKey] uniqueidentifier NULL
@@ -4868,7 +4868,7 @@ IF OBJECT_ID(N'dbo.TblPriceExam', N'U') IS NULL CREATE TABLE [dbo].[TblPriceExam
     [DocNisba] nvarchar(250) NULL,
     [EiadaNo] bigint NULL DEFAULT 0,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
-    [ExamCount] bigint NULL DEFAULT 0,
+    [ExamCount] int NULL DEFAULT 0,
     [ExamMelsavel] nvarchar(250) NULL,
     [ExamNo] bigint NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
@@ -4883,7 +4883,7 @@ IF COL_LENGTH(N'dbo.TblPriceExam', N'DeleteUser') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblPriceExam', N'DocNisba') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [DocNisba] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPriceExam', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [EiadaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPriceExam', N'EiadaTypeNo') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [EiadaTypeNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblPriceExam', N'ExamCount') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ExamCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPriceExam', N'ExamCount') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ExamCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPriceExam', N'ExamMelsavel') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ExamMelsavel] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPriceExam', N'ExamNo') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ExamNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPriceExam', N'ItemID') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ItemID] bigint NULL DEFAULT 0
@@ -4960,7 +4960,7 @@ IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSet
     [defult_curr] nvarchar(250) NULL,
     [DefultUnity] int NULL DEFAULT 0,
     [DeskSlimmingEnabled] bit NULL DEFAULT 0,
-    [DesktopOfflineMaxDays] bigint NULL DEFAULT 0,
+    [DesktopOfflineMaxDays] int NULL DEFAULT 0,
     [DesktopOfflineMirrorPath] nvarchar(250) NULL,
     [DesktopOfflineOnLoss] nvarchar(250) NULL,
     [DocumentClassificationEnabled] bit NULL,
@@ -5023,7 +5023,7 @@ IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSet
     [SendDiagnosticsToSila] bit NULL DEFAULT 0,
     [SendDiagnosticsToVelrato] bit NULL,
     [ServiceJobsEnabled] bit NULL DEFAULT 0,
-    [ServiceJobWaitSeconds] bigint NULL DEFAULT 0,
+    [ServiceJobWaitSeconds] int NULL DEFAULT 0,
     [SetMandobSarNisbaPay] bit NULL DEFAULT 0,
     [SetNisbaTreeByFatora] bit NULL DEFAULT 0,
     [ShowAlbaad] int NULL DEFAULT 0,
@@ -5115,7 +5115,7 @@ IF COL_LENGTH(N'dbo.TblProgSetting', N'DecimalsRate') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblProgSetting', N'defult_curr') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [defult_curr] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DefultUnity') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DefultUnity] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DeskSlimmingEnabled') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DeskSlimmingEnabled] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'DesktopOfflineMaxDays') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DesktopOfflineMaxDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'DesktopOfflineMaxDays') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DesktopOfflineMaxDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DesktopOfflineMirrorPath') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DesktopOfflineMirrorPath] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DesktopOfflineOnLoss') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DesktopOfflineOnLoss] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DocumentClassificationEnabled') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DocumentClassificationEnabled] bit NULL
@@ -5178,7 +5178,7 @@ IF COL_LENGTH(N'dbo.TblProgSetting', N'SearchWithOutEnter') IS NULL ALTER TABLE 
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SendDiagnosticsToSila') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SendDiagnosticsToSila] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SendDiagnosticsToVelrato') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SendDiagnosticsToVelrato] bit NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ServiceJobsEnabled') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ServiceJobsEnabled] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'ServiceJobWaitSeconds') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ServiceJobWaitSeconds] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'ServiceJobWaitSeconds') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ServiceJobWaitSeconds] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SetMandobSarNisbaPay') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SetMandobSarNisbaPay] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SetNisbaTreeByFatora') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SetNisbaTreeByFatora] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ShowAlbaad') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ShowAlbaad] int NULL DEFAULT 0
@@ -5530,7 +5530,7 @@ IF OBJECT_ID(N'dbo.TblReminder', N'U') IS NULL CREATE TABLE [dbo].[TblReminder] 
     [EventAt] datetime NULL,
     [FireAt] datetime NULL,
     [GroupNo] bigint NULL DEFAULT 0,
-    [LeadMinutes] bigint NULL DEFAULT 0,
+    [LeadMinutes] int NULL DEFAULT 0,
     [RecipientDoneAt] datetime NULL,
     [RecipientReadAt] datetime NULL,
     [SaveDate] date NULL,
@@ -5551,7 +5551,7 @@ IF COL_LENGTH(N'dbo.TblReminder', N'Del') IS NULL ALTER TABLE [dbo].[TblReminder
 IF COL_LENGTH(N'dbo.TblReminder', N'EventAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [EventAt] datetime NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'FireAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [FireAt] datetime NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'GroupNo') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [GroupNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblReminder', N'LeadMinutes') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [LeadMinutes] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblReminder', N'LeadMinutes') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [LeadMinutes] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblReminder', N'RecipientDoneAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [RecipientDoneAt] datetime NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'RecipientReadAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [RecipientReadAt] datetime NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SaveDate] date NULL
@@ -5595,7 +5595,7 @@ IF OBJECT_ID(N'dbo.TblRfqQuote', N'U') IS NULL CREATE TABLE [dbo].[TblRfqQuote] 
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [ID] bigint NULL DEFAULT 0,
-    [LeadDays] bigint NULL DEFAULT 0,
+    [LeadDays] int NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [PaymentTerms] nvarchar(250) NULL,
     [RfqDocType] bigint NULL DEFAULT 0,
@@ -5612,7 +5612,7 @@ IF COL_LENGTH(N'dbo.TblRfqQuote', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblR
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [DeleteUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'ID') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [ID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblRfqQuote', N'LeadDays') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [LeadDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblRfqQuote', N'LeadDays') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [LeadDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'Note') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'PaymentTerms') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [PaymentTerms] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'RfqDocType') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [RfqDocType] bigint NULL DEFAULT 0
@@ -5754,14 +5754,14 @@ IF OBJECT_ID(N'dbo.TblSerialNumber', N'U') IS NULL CREATE TABLE [dbo].[TblSerial
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [ItemIDNumber] bigint NULL DEFAULT 0,
-    [SerialItemID] nvarchar(250) NULL,
+    [SerialItemID] bigint NULL DEFAULT 0,
     [SerialKmiaPay] decimal(18,3) NULL DEFAULT 0,
     [SerialKmiaShra] decimal(18,3) NULL DEFAULT 0,
     [SerialNumber] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'ItemIDNumber') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [ItemIDNumber] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialItemID') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialItemID] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialItemID') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialKmiaPay') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialKmiaPay] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialKmiaShra') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialKmiaShra] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialNumber') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialNumber] nvarchar(250) NULL
@@ -6362,7 +6362,7 @@ IF COL_LENGTH(N'dbo.TblTarkebaExpense', N'TreeID') IS NULL ALTER TABLE [dbo].[Tb
 --[TblTelegramBotUsageLimit]
 IF OBJECT_ID(N'dbo.TblTelegramBotUsageLimit', N'U') IS NULL CREATE TABLE [dbo].[TblTelegramBotUsageLimit] (
     [ActualCostUsd] decimal(18,3) NULL DEFAULT 0,
-    [AiRequestCount] bigint NULL DEFAULT 0,
+    [AiRequestCount] int NULL DEFAULT 0,
     [CachedTokens] nvarchar(250) NULL,
     [ChatID] bigint NULL DEFAULT 0,
     [EstimatedCostUsd] decimal(18,3) NULL DEFAULT 0,
@@ -6376,7 +6376,7 @@ IF OBJECT_ID(N'dbo.TblTelegramBotUsageLimit', N'U') IS NULL CREATE TABLE [dbo].[
     [UsageDate] date NULL,
     [UserNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'ActualCostUsd') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [ActualCostUsd] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'AiRequestCount') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [AiRequestCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'AiRequestCount') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [AiRequestCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'CachedTokens') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [CachedTokens] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'ChatID') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [ChatID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'EstimatedCostUsd') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [EstimatedCostUsd] decimal(18,3) NULL DEFAULT 0
@@ -6443,7 +6443,7 @@ IF OBJECT_ID(N'dbo.TblTelegramConversation', N'U') IS NULL CREATE TABLE [dbo].[T
     [Status] nvarchar(250) NULL,
     [SummaryUpToMessageID] bigint NULL DEFAULT 0,
     [TelegramUserId] bigint NULL DEFAULT 0,
-    [TurnCount] bigint NULL DEFAULT 0,
+    [TurnCount] int NULL DEFAULT 0,
     [UserNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'ChatId') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [ChatId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'Del') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [Del] int NULL DEFAULT 0
@@ -6462,7 +6462,7 @@ IF COL_LENGTH(N'dbo.TblTelegramConversation', N'StartedAt') IS NULL ALTER TABLE 
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'Status') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [Status] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'SummaryUpToMessageID') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [SummaryUpToMessageID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'TelegramUserId') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [TelegramUserId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTelegramConversation', N'TurnCount') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [TurnCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTelegramConversation', N'TurnCount') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [TurnCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'UserNo') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [UserNo] bigint NULL DEFAULT 0
 
 --[TblTelegramMessage]
@@ -6549,8 +6549,8 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [CarMoreInfo] nvarchar(250) NULL,
     [CarName] nvarchar(250) NULL,
     [CarYearMade] nvarchar(250) NULL,
-    [CheckInDate] bit NULL DEFAULT 0,
-    [CheckOutDate] bit NULL DEFAULT 0,
+    [CheckInDate] datetime NULL,
+    [CheckOutDate] datetime NULL,
     [ChShowInAllTreeCost] bit NULL DEFAULT 0,
     [ContCode] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
@@ -6624,8 +6624,8 @@ IF COL_LENGTH(N'dbo.TblTree', N'CarMeter') IS NULL ALTER TABLE [dbo].[TblTree] A
 IF COL_LENGTH(N'dbo.TblTree', N'CarMoreInfo') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarMoreInfo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'CarName') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'CarYearMade') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarYearMade] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTree', N'CheckInDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CheckInDate] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTree', N'CheckOutDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CheckOutDate] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTree', N'CheckInDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CheckInDate] datetime NULL
+IF COL_LENGTH(N'dbo.TblTree', N'CheckOutDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CheckOutDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblTree', N'ChShowInAllTreeCost') IS NULL ALTER TABLE [dbo].[TblTree] ADD [ChShowInAllTreeCost] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'ContCode') IS NULL ALTER TABLE [dbo].[TblTree] ADD [ContCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'Del') IS NULL ALTER TABLE [dbo].[TblTree] ADD [Del] int NULL DEFAULT 0
@@ -7187,28 +7187,28 @@ IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'State') IS NULL ALTER TABLE [dbo].[
 
 --[TblVelratoServiceJobKind]
 IF OBJECT_ID(N'dbo.TblVelratoServiceJobKind', N'U') IS NULL CREATE TABLE [dbo].[TblVelratoServiceJobKind] (
-    [AllowedHourFrom] bit NULL DEFAULT 0,
-    [AllowedHourTo] bit NULL DEFAULT 0,
+    [AllowedHourFrom] int NULL DEFAULT 0,
+    [AllowedHourTo] int NULL DEFAULT 0,
     [Caption] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [Enabled] nvarchar(250) NULL,
-    [IntervalMinutes] bigint NULL DEFAULT 0,
+    [IntervalMinutes] int NULL DEFAULT 0,
     [Kind] nvarchar(250) NULL,
     [LastResult] nvarchar(250) NULL,
     [LastRunUtc] datetime NULL,
     [NextRunUtc] datetime NULL)
-IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'AllowedHourFrom') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [AllowedHourFrom] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'AllowedHourTo') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [AllowedHourTo] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'AllowedHourFrom') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [AllowedHourFrom] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'AllowedHourTo') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [AllowedHourTo] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Caption') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Caption] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Del') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'EditDate') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'EditTime') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'EditUser') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Enabled') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Enabled] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'IntervalMinutes') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [IntervalMinutes] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'IntervalMinutes') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [IntervalMinutes] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Kind') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Kind] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'LastResult') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [LastResult] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'LastRunUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [LastRunUtc] datetime NULL
@@ -7286,7 +7286,7 @@ IF OBJECT_ID(N'dbo.TblWelvezoNaqlList', N'U') IS NULL CREATE TABLE [dbo].[TblWel
     [WelvezoNaqlListAlwasf] nvarchar(max) NULL,
     [WelvezoNaqlListName] nvarchar(250) NULL,
     [WelvezoNaqlListNo] bigint NULL DEFAULT 0,
-    [WelvezoNaqlQema] nvarchar(250) NULL)
+    [WelvezoNaqlQema] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'Del') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [DeleteUser] bigint NULL DEFAULT 0
@@ -7298,7 +7298,7 @@ IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlCityID') IS NULL ALTER TAB
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlListAlwasf') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlListAlwasf] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlListName') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlListName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlListNo') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlListNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlQema') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlQema] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlQema') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlQema] decimal(18,3) NULL DEFAULT 0
 
 --[TblWelvezoNaqlListPrice]
 IF OBJECT_ID(N'dbo.TblWelvezoNaqlListPrice', N'U') IS NULL CREATE TABLE [dbo].[TblWelvezoNaqlListPrice] (
@@ -7306,11 +7306,11 @@ IF OBJECT_ID(N'dbo.TblWelvezoNaqlListPrice', N'U') IS NULL CREATE TABLE [dbo].[T
     [WelvezoHajezKmia] nvarchar(250) NULL,
     [WelvezoNaqlCityID] bigint NULL DEFAULT 0,
     [WelvezoNaqlListID] bigint NULL DEFAULT 0,
-    [WelvezoNaqlQema] nvarchar(250) NULL)
+    [WelvezoNaqlQema] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlListPrice', N'WelvezoHajezKmia') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlListPrice] ADD [WelvezoHajezKmia] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlListPrice', N'WelvezoNaqlCityID') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlListPrice] ADD [WelvezoNaqlCityID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlListPrice', N'WelvezoNaqlListID') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlListPrice] ADD [WelvezoNaqlListID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWelvezoNaqlListPrice', N'WelvezoNaqlQema') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlListPrice] ADD [WelvezoNaqlQema] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlListPrice', N'WelvezoNaqlQema') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlListPrice] ADD [WelvezoNaqlQema] decimal(18,3) NULL DEFAULT 0
 
 --[TblWhatsAppAutomationRule]
 IF OBJECT_ID(N'dbo.TblWhatsAppAutomationRule', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppAutomationRule] (
@@ -7339,11 +7339,11 @@ IF OBJECT_ID(N'dbo.TblWhatsAppBatch', N'U') IS NULL CREATE TABLE [dbo].[TblWhats
     [CreatedBy] nvarchar(100) NULL,
     [CreatedDeviceFingerprint] nvarchar(250) NULL,
     [CreatedUtc] datetime2 NULL,
-    [DelayMaxSeconds] bigint NULL DEFAULT 0,
-    [DelayMinSeconds] bigint NULL DEFAULT 0,
-    [PauseEveryCount] bigint NULL DEFAULT 0,
-    [PauseMaxSeconds] bigint NULL DEFAULT 0,
-    [PauseMinSeconds] bigint NULL DEFAULT 0,
+    [DelayMaxSeconds] int NULL DEFAULT 0,
+    [DelayMinSeconds] int NULL DEFAULT 0,
+    [PauseEveryCount] int NULL DEFAULT 0,
+    [PauseMaxSeconds] int NULL DEFAULT 0,
+    [PauseMinSeconds] int NULL DEFAULT 0,
     [PauseRequested] bigint NULL DEFAULT 0,
     [RetryDefiniteFailures] nvarchar(250) NULL,
     [RowVersion] rowversion NOT NULL,
@@ -7356,11 +7356,11 @@ IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CompletedUtc') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CreatedBy') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CreatedBy] nvarchar(100) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CreatedDeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CreatedDeviceFingerprint] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'DelayMaxSeconds') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [DelayMaxSeconds] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'DelayMinSeconds') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [DelayMinSeconds] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseEveryCount') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [PauseEveryCount] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseMaxSeconds') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [PauseMaxSeconds] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseMinSeconds') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [PauseMinSeconds] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'DelayMaxSeconds') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [DelayMaxSeconds] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'DelayMinSeconds') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [DelayMinSeconds] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseEveryCount') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [PauseEveryCount] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseMaxSeconds') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [PauseMaxSeconds] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseMinSeconds') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [PauseMinSeconds] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseRequested') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [PauseRequested] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'RetryDefiniteFailures') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [RetryDefiniteFailures] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [RowVersion] rowversion NOT NULL
@@ -7462,7 +7462,7 @@ IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'TemporaryBytes') IS NULL ALTER TABL
 IF OBJECT_ID(N'dbo.TblWhatsAppOutbox', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppOutbox] (
     [OutboxId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AssignedDispatcherFingerprint] nvarchar(250) NULL,
-    [AttemptCount] bigint NULL DEFAULT 0,
+    [AttemptCount] int NULL DEFAULT 0,
     [BatchId] bigint NULL DEFAULT 0,
     [CancellationRequested] nvarchar(250) NULL,
     [CancellationRequestedAtUtc] datetime NULL,
@@ -7492,7 +7492,7 @@ IF OBJECT_ID(N'dbo.TblWhatsAppOutbox', N'U') IS NULL CREATE TABLE [dbo].[TblWhat
     [UpdatedByUser] nvarchar(250) NULL,
     [UserMessage] nvarchar(max) NULL)
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'AssignedDispatcherFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [AssignedDispatcherFingerprint] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'AttemptCount') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [AttemptCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'AttemptCount') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [AttemptCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'BatchId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [BatchId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CancellationRequested') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CancellationRequested] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CancellationRequestedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CancellationRequestedAtUtc] datetime NULL

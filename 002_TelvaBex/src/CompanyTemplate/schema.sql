@@ -139,8 +139,8 @@ CREATE TABLE [dbo].[TblBarcode] (
     [Alertefa] decimal(18,3) NULL DEFAULT 0,
     [Alhozma] nvarchar(250) NULL,
     [Altol] decimal(18,3) NULL DEFAULT 0,
-    [BarcodeSale] bit NULL DEFAULT 0,
-    [BarcodeUnitID] bit NULL DEFAULT 0,
+    [BarcodeSale] decimal(18,3) NULL DEFAULT 0,
+    [BarcodeUnitID] bigint NULL DEFAULT 0,
     [ItemBarcode] nvarchar(250) NULL,
     [ItemID] bigint NULL DEFAULT 0,
     [SubPackCode] nvarchar(250) NULL
@@ -149,7 +149,7 @@ GO
 
 CREATE TABLE [dbo].[TblBarcodeCreator] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Barcode] bit NULL DEFAULT 0,
+    [Barcode] nvarchar(250) NULL,
     [ChHideSar] bit NULL DEFAULT 0,
     [Text1] nvarchar(max) NULL,
     [Text2] nvarchar(max) NULL,
@@ -294,7 +294,7 @@ CREATE TABLE [dbo].[TblCrmCase] (
     [OwnerUser] nvarchar(250) NULL,
     [PartyId] bigint NULL DEFAULT 0,
     [Priority] bigint NULL DEFAULT 0,
-    [ReopenCount] bigint NULL DEFAULT 0,
+    [ReopenCount] int NULL DEFAULT 0,
     [Status] nvarchar(250) NULL
 )
 GO
@@ -395,10 +395,10 @@ CREATE TABLE [dbo].[TblCrmParty] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Archived] nvarchar(250) NULL,
     [CreatedUtc] datetime2 NULL,
-    [CreditDays] bigint NULL DEFAULT 0,
+    [CreditDays] int NULL DEFAULT 0,
     [DueDate] datetime NULL,
-    [Lat] nvarchar(250) NULL,
-    [Lng] nvarchar(250) NULL,
+    [Lat] decimal(18,8) NULL DEFAULT 0,
+    [Lng] decimal(18,8) NULL DEFAULT 0,
     [LocationSource] nvarchar(250) NULL,
     [LocationUtc] datetime NULL,
     [Name] nvarchar(250) NULL,
@@ -422,9 +422,9 @@ GO
 
 CREATE TABLE [dbo].[TblCrmSettings] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [DefaultCreditDays] bigint NULL DEFAULT 0,
+    [DefaultCreditDays] int NULL DEFAULT 0,
     [Enabled] nvarchar(250) NULL,
-    [StaleDealDays] bigint NULL DEFAULT 0,
+    [StaleDealDays] int NULL DEFAULT 0,
     [Version] nvarchar(250) NULL,
     [VisitMatchMeters] decimal(18,3) NULL DEFAULT 0,
     [VisitProofEnabled] bit NULL DEFAULT 0
@@ -434,15 +434,15 @@ GO
 CREATE TABLE [dbo].[TblCrmVisit] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ActivityId] bigint NULL DEFAULT 0,
-    [CheckInAccuracy] bit NULL DEFAULT 0,
-    [CheckInDenied] bit NULL DEFAULT 0,
-    [CheckInLat] bit NULL DEFAULT 0,
-    [CheckInLng] bit NULL DEFAULT 0,
-    [CheckInUtc] bit NULL DEFAULT 0,
-    [CheckOutAccuracy] bit NULL DEFAULT 0,
-    [CheckOutLat] bit NULL DEFAULT 0,
-    [CheckOutLng] bit NULL DEFAULT 0,
-    [CheckOutUtc] bit NULL DEFAULT 0,
+    [CheckInAccuracy] decimal(18,8) NULL DEFAULT 0,
+    [CheckInDenied] nvarchar(250) NULL,
+    [CheckInLat] decimal(18,8) NULL DEFAULT 0,
+    [CheckInLng] decimal(18,8) NULL DEFAULT 0,
+    [CheckInUtc] datetime NULL,
+    [CheckOutAccuracy] decimal(18,8) NULL DEFAULT 0,
+    [CheckOutLat] decimal(18,8) NULL DEFAULT 0,
+    [CheckOutLng] decimal(18,8) NULL DEFAULT 0,
+    [CheckOutUtc] datetime NULL,
     [DistanceMeters] decimal(18,3) NULL DEFAULT 0,
     [Notes] nvarchar(max) NULL,
     [PartyId] bigint NULL DEFAULT 0,
@@ -761,8 +761,8 @@ CREATE TABLE [dbo].[TblEsal] (
     [CurrCost_ma] decimal(18,3) NULL DEFAULT 0,
     [CurrEsalAlkhasm] decimal(18,3) NULL DEFAULT 0,
     [CurrEsalAlQema] decimal(18,3) NULL DEFAULT 0,
-    [CurrEsalAlQema_da] nvarchar(250) NULL,
-    [CurrEsalAlQema_ma] nvarchar(250) NULL,
+    [CurrEsalAlQema_da] decimal(18,3) NULL DEFAULT 0,
+    [CurrEsalAlQema_ma] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
     [CurrID_da] bigint NULL DEFAULT 0,
     [CurrID_ma] bigint NULL DEFAULT 0,
@@ -783,11 +783,11 @@ CREATE TABLE [dbo].[TblEsal] (
     [EditUser] bigint NULL DEFAULT 0,
     [EsalAlkhasm] decimal(18,3) NULL DEFAULT 0,
     [EsalAlQema] decimal(18,3) NULL DEFAULT 0,
-    [EsalAlQema_da] nvarchar(250) NULL,
+    [EsalAlQema_da] decimal(18,3) NULL DEFAULT 0,
     [EsalAlQema_ma] decimal(18,3) NULL DEFAULT 0,
     [EsalID] bigint NULL DEFAULT 0,
     [EsalNote] nvarchar(max) NULL,
-    [EsalPrinted] nvarchar(250) NULL,
+    [EsalPrinted] int NULL DEFAULT 0,
     [EsalSarfTypeWelvezoDriver] decimal(18,3) NULL DEFAULT 0,
     [EsalSarfWelvezoDriver] decimal(18,3) NULL DEFAULT 0,
     [Family] nvarchar(250) NULL,
@@ -855,7 +855,7 @@ CREATE TABLE [dbo].[TblEwa] (
     [ItemID] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [RoomChargeUnit] nvarchar(250) NULL,
-    [RoomInvoiceDays] bigint NULL DEFAULT 0,
+    [RoomInvoiceDays] int NULL DEFAULT 0,
     [RoomInvoiceDocumentType] bigint NULL DEFAULT 0,
     [RoomInvoiceID] bigint NULL DEFAULT 0,
     [RoomNo] nvarchar(250) NULL,
@@ -870,8 +870,8 @@ CREATE TABLE [dbo].[TblFatora] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [BillState] bigint NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
-    [CheckInDate] bit NULL DEFAULT 0,
-    [CheckOutDate] bit NULL DEFAULT 0,
+    [CheckInDate] datetime NULL,
+    [CheckOutDate] datetime NULL,
     [CompanyID] bigint NULL DEFAULT 0,
     [CurrFatoraAlbaqy] decimal(18,3) NULL DEFAULT 0,
     [CurrFatoraAlkhasm] decimal(18,3) NULL DEFAULT 0,
@@ -910,7 +910,7 @@ CREATE TABLE [dbo].[TblFatora] (
     [FatoraBusy] decimal(18,3) NULL DEFAULT 0,
     [FatoraBusyHost] nvarchar(250) NULL,
     [FatoraBusyUntil] datetime NULL,
-    [FatoraBusyUser] nvarchar(250) NULL,
+    [FatoraBusyUser] bigint NULL DEFAULT 0,
     [FatoraDetailsNote] nvarchar(max) NULL,
     [FatoraDocumentType] bigint NULL DEFAULT 0,
     [FatoraGarmetraDocumentType] bigint NULL DEFAULT 0,
@@ -919,7 +919,7 @@ CREATE TABLE [dbo].[TblFatora] (
     [FatoraID] bigint NULL DEFAULT 0,
     [FatoraNote] nvarchar(max) NULL,
     [FatoraPayShraID] bigint NULL DEFAULT 0,
-    [FatoraPrinted] decimal(18,3) NULL DEFAULT 0,
+    [FatoraPrinted] int NULL DEFAULT 0,
     [FatoraTotal] decimal(18,3) NULL DEFAULT 0,
     [FatoraType] bigint NULL DEFAULT 0,
     [FinancialTxnID] bigint NULL DEFAULT 0,
@@ -1010,7 +1010,7 @@ CREATE TABLE [dbo].[TblFatoraHaraka] (
     [Almadfo] decimal(18,3) NULL DEFAULT 0,
     [AltahmelQema] decimal(18,3) NULL DEFAULT 0,
     [Altol] decimal(18,3) NULL DEFAULT 0,
-    [BarcodeID] bit NULL DEFAULT 0,
+    [BarcodeID] bigint NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CarIDNo] nvarchar(250) NULL,
     [CostAllocationPercent] decimal(18,3) NULL DEFAULT 0,
@@ -1019,7 +1019,7 @@ CREATE TABLE [dbo].[TblFatoraHaraka] (
     [CurrSar] decimal(18,3) NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
     [CysarexBarcode] nvarchar(250) NULL,
-    [CysarexBarcodeID] decimal(18,3) NULL DEFAULT 0,
+    [CysarexBarcodeID] bigint NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
     [DocumentWait] int NULL DEFAULT 0,
@@ -1123,7 +1123,7 @@ CREATE TABLE [dbo].[TblFinancialTxn] (
     [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidID] bigint NULL DEFAULT 0,
     [ReminderDate] datetime NULL,
-    [ReminderLeadMinutes] bigint NULL DEFAULT 0,
+    [ReminderLeadMinutes] int NULL DEFAULT 0,
     [ReminderNote] nvarchar(max) NULL,
     [ReminderOpenedDate] datetime NULL,
     [ReminderTime] datetime NULL,
@@ -1430,7 +1430,7 @@ CREATE TABLE [dbo].[TblItem] (
     [MontajColor5] nvarchar(250) NULL,
     [Name] nvarchar(250) NULL,
     [RoomCareType] bigint NULL DEFAULT 0,
-    [RoomCount] bigint NULL DEFAULT 0,
+    [RoomCount] int NULL DEFAULT 0,
     [RoomFloor] nvarchar(250) NULL,
     [RoomNo] nvarchar(250) NULL,
     [RoomStatus] decimal(18,3) NULL DEFAULT 0,
@@ -1709,8 +1709,8 @@ GO
 
 CREATE TABLE [dbo].[TblLabProfileReference] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AgeFromDays] bigint NULL DEFAULT 0,
-    [AgeToDays] bigint NULL DEFAULT 0,
+    [AgeFromDays] int NULL DEFAULT 0,
+    [AgeToDays] int NULL DEFAULT 0,
     [CriticalHigh] nvarchar(250) NULL,
     [CriticalLow] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
@@ -2255,7 +2255,7 @@ CREATE TABLE [dbo].[TblMarbleDailyWage] (
     [AmountCurrency] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
-    [DayCount] bigint NULL DEFAULT 0,
+    [DayCount] int NULL DEFAULT 0,
     [DayRate] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [ExpenseTreeID] bigint NULL DEFAULT 0,
@@ -2287,12 +2287,12 @@ CREATE TABLE [dbo].[TblMarbleGroup] (
     [LengthCm] decimal(18,3) NULL DEFAULT 0,
     [MaterialLineID] bigint NULL DEFAULT 0,
     [ParcelReference] nvarchar(250) NULL,
-    [PieceCount] bigint NULL DEFAULT 0,
+    [PieceCount] int NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [SketchMarkup] nvarchar(250) NULL,
-    [SourceBarcodeID] decimal(18,3) NULL DEFAULT 0,
+    [SourceBarcodeID] bigint NULL DEFAULT 0,
     [ThicknessCm] nvarchar(250) NULL,
     [Version] nvarchar(250) NULL,
     [WidthCm] decimal(18,3) NULL DEFAULT 0
@@ -2589,7 +2589,7 @@ CREATE TABLE [dbo].[TblMedicalTextTemplate] (
     [IsDoctorTemplate] bit NULL DEFAULT 0,
     [IsFavorite] bit NULL DEFAULT 0,
     [LastUseDate] datetime NULL,
-    [UseCount] bit NULL DEFAULT 0
+    [UseCount] int NULL DEFAULT 0
 )
 GO
 
@@ -2788,7 +2788,7 @@ CREATE TABLE [dbo].[TblPresDuration] (
     [Del] int NULL DEFAULT 0,
     [Duration] nvarchar(250) NULL,
     [DurationCode] nvarchar(250) NULL,
-    [DurationDays] bigint NULL DEFAULT 0
+    [DurationDays] int NULL DEFAULT 0
 )
 GO
 
@@ -2831,7 +2831,7 @@ CREATE TABLE [dbo].[TblPresVisit] (
     [MedicationId] bigint NULL DEFAULT 0,
     [MedicationName] nvarchar(250) NULL,
     [PrescriptionID] bigint NULL DEFAULT 0,
-    [PresDurationDays] bigint NULL DEFAULT 0,
+    [PresDurationDays] int NULL DEFAULT 0,
     [PresFrequencyCode] nvarchar(250) NULL,
     [PresItemID] bigint NULL DEFAULT 0,
     [PresLineKey] uniqueidentifier NULL,
@@ -2867,7 +2867,7 @@ CREATE TABLE [dbo].[TblPriceExam] (
     [DocNisba] nvarchar(250) NULL,
     [EiadaNo] bigint NULL DEFAULT 0,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
-    [ExamCount] bigint NULL DEFAULT 0,
+    [ExamCount] int NULL DEFAULT 0,
     [ExamMelsavel] nvarchar(250) NULL,
     [ExamNo] bigint NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
@@ -2936,7 +2936,7 @@ CREATE TABLE [dbo].[TblProgSetting] (
     [defult_curr] nvarchar(250) NULL,
     [DefultUnity] int NULL DEFAULT 0,
     [DeskSlimmingEnabled] bit NULL DEFAULT 0,
-    [DesktopOfflineMaxDays] bigint NULL DEFAULT 0,
+    [DesktopOfflineMaxDays] int NULL DEFAULT 0,
     [DesktopOfflineMirrorPath] nvarchar(250) NULL,
     [DesktopOfflineOnLoss] nvarchar(250) NULL,
     [DocumentClassificationEnabled] bit NULL,
@@ -2999,7 +2999,7 @@ CREATE TABLE [dbo].[TblProgSetting] (
     [SendDiagnosticsToSila] bit NULL DEFAULT 0,
     [SendDiagnosticsToVelrato] bit NULL,
     [ServiceJobsEnabled] bit NULL DEFAULT 0,
-    [ServiceJobWaitSeconds] bigint NULL DEFAULT 0,
+    [ServiceJobWaitSeconds] int NULL DEFAULT 0,
     [SetMandobSarNisbaPay] bit NULL DEFAULT 0,
     [SetNisbaTreeByFatora] bit NULL DEFAULT 0,
     [ShowAlbaad] int NULL DEFAULT 0,
@@ -3221,7 +3221,7 @@ CREATE TABLE [dbo].[TblReminder] (
     [EventAt] datetime NULL,
     [FireAt] datetime NULL,
     [GroupNo] bigint NULL DEFAULT 0,
-    [LeadMinutes] bigint NULL DEFAULT 0,
+    [LeadMinutes] int NULL DEFAULT 0,
     [RecipientDoneAt] datetime NULL,
     [RecipientReadAt] datetime NULL,
     [SaveDate] date NULL,
@@ -3259,7 +3259,7 @@ CREATE TABLE [dbo].[TblRfqQuote] (
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [ID] bigint NULL DEFAULT 0,
-    [LeadDays] bigint NULL DEFAULT 0,
+    [LeadDays] int NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [PaymentTerms] nvarchar(250) NULL,
     [RfqDocType] bigint NULL DEFAULT 0,
@@ -3632,7 +3632,7 @@ CREATE TABLE [dbo].[TblSerialNumber] (
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [ItemIDNumber] bigint NULL DEFAULT 0,
-    [SerialItemID] nvarchar(250) NULL,
+    [SerialItemID] bigint NULL DEFAULT 0,
     [SerialKmiaPay] decimal(18,3) NULL DEFAULT 0,
     [SerialKmiaShra] decimal(18,3) NULL DEFAULT 0,
     [SerialNumber] nvarchar(250) NULL
@@ -3987,7 +3987,7 @@ GO
 
 CREATE TABLE [dbo].[TblTelegramBotUsageLimit] (
     [ActualCostUsd] decimal(18,3) NULL DEFAULT 0,
-    [AiRequestCount] bigint NULL DEFAULT 0,
+    [AiRequestCount] int NULL DEFAULT 0,
     [CachedTokens] nvarchar(250) NULL,
     [ChatID] bigint NULL DEFAULT 0,
     [EstimatedCostUsd] decimal(18,3) NULL DEFAULT 0,
@@ -4041,7 +4041,7 @@ CREATE TABLE [dbo].[TblTelegramConversation] (
     [Status] nvarchar(250) NULL,
     [SummaryUpToMessageID] bigint NULL DEFAULT 0,
     [TelegramUserId] bigint NULL DEFAULT 0,
-    [TurnCount] bigint NULL DEFAULT 0,
+    [TurnCount] int NULL DEFAULT 0,
     [UserNo] bigint NULL DEFAULT 0
 )
 GO
@@ -4100,8 +4100,8 @@ CREATE TABLE [dbo].[TblTree] (
     [CarMoreInfo] nvarchar(250) NULL,
     [CarName] nvarchar(250) NULL,
     [CarYearMade] nvarchar(250) NULL,
-    [CheckInDate] bit NULL DEFAULT 0,
-    [CheckOutDate] bit NULL DEFAULT 0,
+    [CheckInDate] datetime NULL,
+    [CheckOutDate] datetime NULL,
     [ChShowInAllTreeCost] bit NULL DEFAULT 0,
     [ContCode] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
@@ -4459,15 +4459,15 @@ CREATE TABLE [dbo].[TblVelratoServiceJob] (
 GO
 
 CREATE TABLE [dbo].[TblVelratoServiceJobKind] (
-    [AllowedHourFrom] bit NULL DEFAULT 0,
-    [AllowedHourTo] bit NULL DEFAULT 0,
+    [AllowedHourFrom] int NULL DEFAULT 0,
+    [AllowedHourTo] int NULL DEFAULT 0,
     [Caption] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [Enabled] nvarchar(250) NULL,
-    [IntervalMinutes] bigint NULL DEFAULT 0,
+    [IntervalMinutes] int NULL DEFAULT 0,
     [Kind] nvarchar(250) NULL,
     [LastResult] nvarchar(250) NULL,
     [LastRunUtc] datetime NULL,
@@ -4526,7 +4526,7 @@ CREATE TABLE [dbo].[TblWelvezoNaqlList] (
     [WelvezoNaqlListAlwasf] nvarchar(max) NULL,
     [WelvezoNaqlListName] nvarchar(250) NULL,
     [WelvezoNaqlListNo] bigint NULL DEFAULT 0,
-    [WelvezoNaqlQema] nvarchar(250) NULL
+    [WelvezoNaqlQema] decimal(18,3) NULL DEFAULT 0
 )
 GO
 
@@ -4535,7 +4535,7 @@ CREATE TABLE [dbo].[TblWelvezoNaqlListPrice] (
     [WelvezoHajezKmia] nvarchar(250) NULL,
     [WelvezoNaqlCityID] bigint NULL DEFAULT 0,
     [WelvezoNaqlListID] bigint NULL DEFAULT 0,
-    [WelvezoNaqlQema] nvarchar(250) NULL
+    [WelvezoNaqlQema] decimal(18,3) NULL DEFAULT 0
 )
 GO
 
@@ -4558,11 +4558,11 @@ CREATE TABLE [dbo].[TblWhatsAppBatch] (
     [CreatedBy] nvarchar(100) NULL,
     [CreatedDeviceFingerprint] nvarchar(250) NULL,
     [CreatedUtc] datetime2 NULL,
-    [DelayMaxSeconds] bigint NULL DEFAULT 0,
-    [DelayMinSeconds] bigint NULL DEFAULT 0,
-    [PauseEveryCount] bigint NULL DEFAULT 0,
-    [PauseMaxSeconds] bigint NULL DEFAULT 0,
-    [PauseMinSeconds] bigint NULL DEFAULT 0,
+    [DelayMaxSeconds] int NULL DEFAULT 0,
+    [DelayMinSeconds] int NULL DEFAULT 0,
+    [PauseEveryCount] int NULL DEFAULT 0,
+    [PauseMaxSeconds] int NULL DEFAULT 0,
+    [PauseMinSeconds] int NULL DEFAULT 0,
     [PauseRequested] bigint NULL DEFAULT 0,
     [RetryDefiniteFailures] nvarchar(250) NULL,
     [RowVersion] rowversion NOT NULL,
@@ -4629,7 +4629,7 @@ GO
 CREATE TABLE [dbo].[TblWhatsAppOutbox] (
     [OutboxId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AssignedDispatcherFingerprint] nvarchar(250) NULL,
-    [AttemptCount] bigint NULL DEFAULT 0,
+    [AttemptCount] int NULL DEFAULT 0,
     [BatchId] bigint NULL DEFAULT 0,
     [CancellationRequested] nvarchar(250) NULL,
     [CancellationRequestedAtUtc] datetime NULL,
