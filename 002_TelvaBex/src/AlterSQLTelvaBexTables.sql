@@ -441,7 +441,7 @@ IF OBJECT_ID(N'dbo.TblCrmActivity', N'U') IS NULL CREATE TABLE [dbo].[TblCrmActi
     [Archived] nvarchar(250) NULL,
     [AssignedBy] bigint NULL DEFAULT 0,
     [AssignedUtc] datetime NULL,
-    [CompletedUtc] datetime NULL,
+    [CompletedUtc] datetime2(7) NULL,
     [DealId] bigint NULL DEFAULT 0,
     [DueDate] datetime NULL,
     [Name] nvarchar(250) NULL,
@@ -456,7 +456,7 @@ IF COL_LENGTH(N'dbo.TblCrmActivity', N'ActivityTypeId') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblCrmActivity', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [Archived] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCrmActivity', N'AssignedBy') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [AssignedBy] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmActivity', N'AssignedUtc') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [AssignedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'CompletedUtc') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [CompletedUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblCrmActivity', N'CompletedUtc') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [CompletedUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblCrmActivity', N'DealId') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [DealId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmActivity', N'DueDate') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [DueDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblCrmActivity', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [Name] nvarchar(250) NULL
@@ -568,14 +568,14 @@ IF OBJECT_ID(N'dbo.TblCrmEvent', N'U') IS NULL CREATE TABLE [dbo].[TblCrmEvent] 
     [Details] nvarchar(max) NULL,
     [EntityId] bigint NULL DEFAULT 0,
     [EntityKind] nvarchar(250) NULL,
-    [OccurredUtc] datetime NULL,
+    [OccurredUtc] datetime2(7) NULL,
     [PartyId] bigint NULL DEFAULT 0,
     [UserNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblCrmEvent', N'Action') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [Action] char(1) NULL
 IF COL_LENGTH(N'dbo.TblCrmEvent', N'Details') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [Details] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblCrmEvent', N'EntityId') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [EntityId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmEvent', N'EntityKind') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [EntityKind] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'OccurredUtc') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [OccurredUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblCrmEvent', N'OccurredUtc') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [OccurredUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblCrmEvent', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [PartyId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmEvent', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [UserNo] bigint NULL DEFAULT 0
 
@@ -706,7 +706,7 @@ IF OBJECT_ID(N'dbo.TblCrmVisit', N'U') IS NULL CREATE TABLE [dbo].[TblCrmVisit] 
     [CheckOutAccuracy] decimal(18,8) NULL DEFAULT 0,
     [CheckOutLat] decimal(18,8) NULL DEFAULT 0,
     [CheckOutLng] decimal(18,8) NULL DEFAULT 0,
-    [CheckOutUtc] datetime NULL,
+    [CheckOutUtc] datetime2(7) NULL,
     [DistanceMeters] decimal(18,3) NULL DEFAULT 0,
     [Notes] nvarchar(max) NULL,
     [PartyId] bigint NULL DEFAULT 0,
@@ -722,7 +722,7 @@ IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInUtc') IS NULL ALTER TABLE [dbo].[TblC
 IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutAccuracy') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutAccuracy] decimal(18,8) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutLat') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutLat] decimal(18,8) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutLng') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutLng] decimal(18,8) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutUtc') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutUtc') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblCrmVisit', N'DistanceMeters') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [DistanceMeters] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCrmVisit', N'Notes') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [Notes] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblCrmVisit', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [PartyId] bigint NULL DEFAULT 0
@@ -2203,7 +2203,7 @@ IF OBJECT_ID(N'dbo.TblInventoryRevaluationAudit', N'U') IS NULL CREATE TABLE [db
     [MovementID] bigint NULL DEFAULT 0,
     [NewCostTotal] decimal(18,3) NULL DEFAULT 0,
     [NewUnitCost] decimal(18,3) NULL DEFAULT 0,
-    [OccurredAt] datetime NULL,
+    [OccurredAt] datetime2(7) NULL,
     [OldCostTotal] decimal(18,3) NULL DEFAULT 0,
     [OldUnitCost] decimal(18,3) NULL DEFAULT 0,
     [TriggerDocumentType] bigint NULL DEFAULT 0,
@@ -2212,7 +2212,7 @@ IF OBJECT_ID(N'dbo.TblInventoryRevaluationAudit', N'U') IS NULL CREATE TABLE [db
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'MovementID') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [MovementID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'NewCostTotal') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [NewCostTotal] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'NewUnitCost') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [NewUnitCost] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'OccurredAt') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [OccurredAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'OccurredAt') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [OccurredAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'OldCostTotal') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [OldCostTotal] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'OldUnitCost') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [OldUnitCost] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'TriggerDocumentType') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [TriggerDocumentType] bigint NULL DEFAULT 0
@@ -2735,7 +2735,7 @@ IF OBJECT_ID(N'dbo.TblLabDeviceMessage', N'U') IS NULL CREATE TABLE [dbo].[TblLa
     [ProcessingID] bigint NULL DEFAULT 0,
     [RawHash] nvarchar(250) NULL,
     [RawText] nvarchar(max) NULL,
-    [ReceivedAt] datetime NULL,
+    [ReceivedAt] datetime2(7) NULL,
     [RemoteIp] nvarchar(250) NULL,
     [SampleID] bigint NULL DEFAULT 0,
     [Status] nvarchar(250) NULL,
@@ -2749,7 +2749,7 @@ IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ParsedAt') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ProcessingID') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [ProcessingID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'RawHash') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [RawHash] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'RawText') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [RawText] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ReceivedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [ReceivedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ReceivedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [ReceivedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'RemoteIp') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [RemoteIp] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'SampleID') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [SampleID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'Status') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [Status] nvarchar(250) NULL
@@ -2758,7 +2758,7 @@ IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'TotalLength') IS NULL ALTER TABLE [d
 --[TblLabDeviceResult]
 IF OBJECT_ID(N'dbo.TblLabDeviceResult', N'U') IS NULL CREATE TABLE [dbo].[TblLabDeviceResult] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AnalyzedAt] datetime NULL,
+    [AnalyzedAt] datetime2(7) NULL,
     [AppliedReportID] bigint NULL DEFAULT 0,
     [ConvertedValue] decimal(18,3) NULL DEFAULT 0,
     [DeviceCode] nvarchar(250) NULL,
@@ -2778,7 +2778,7 @@ IF OBJECT_ID(N'dbo.TblLabDeviceResult', N'U') IS NULL CREATE TABLE [dbo].[TblLab
     [StatusReason] nvarchar(max) NULL,
     [TargetUnit] nvarchar(250) NULL,
     [TemplateFieldID] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'AnalyzedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [AnalyzedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'AnalyzedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [AnalyzedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'AppliedReportID') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [AppliedReportID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'ConvertedValue') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [ConvertedValue] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'DeviceCode') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [DeviceCode] nvarchar(250) NULL
@@ -2967,7 +2967,7 @@ IF OBJECT_ID(N'dbo.TblLabQcRecord', N'U') IS NULL CREATE TABLE [dbo].[TblLabQcRe
     [Passed] nvarchar(250) NULL,
     [ProfileID] bigint NULL DEFAULT 0,
     [ReagentLotID] bigint NULL DEFAULT 0,
-    [RunAt] datetime NULL,
+    [RunAt] datetime2(7) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -2978,7 +2978,7 @@ IF COL_LENGTH(N'dbo.TblLabQcRecord', N'ObservedText') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'Passed') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [Passed] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'ProfileID') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [ProfileID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'ReagentLotID') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [ReagentLotID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabQcRecord', N'RunAt') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [RunAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabQcRecord', N'RunAt') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [RunAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -3063,7 +3063,7 @@ IF COL_LENGTH(N'dbo.TblLabReportGroup', N'SaveUser') IS NULL ALTER TABLE [dbo].[
 --[TblLabResultApproval]
 IF OBJECT_ID(N'dbo.TblLabResultApproval', N'U') IS NULL CREATE TABLE [dbo].[TblLabResultApproval] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ApprovedAt] datetime NULL,
+    [ApprovedAt] datetime2(7) NULL,
     [ApprovedBy] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [EditDate] date NULL,
@@ -3079,7 +3079,7 @@ IF OBJECT_ID(N'dbo.TblLabResultApproval', N'U') IS NULL CREATE TABLE [dbo].[TblL
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblLabResultApproval', N'ApprovedAt') IS NULL ALTER TABLE [dbo].[TblLabResultApproval] ADD [ApprovedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabResultApproval', N'ApprovedAt') IS NULL ALTER TABLE [dbo].[TblLabResultApproval] ADD [ApprovedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabResultApproval', N'ApprovedBy') IS NULL ALTER TABLE [dbo].[TblLabResultApproval] ADD [ApprovedBy] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultApproval', N'Del') IS NULL ALTER TABLE [dbo].[TblLabResultApproval] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultApproval', N'EditDate') IS NULL ALTER TABLE [dbo].[TblLabResultApproval] ADD [EditDate] date NULL
@@ -3099,7 +3099,7 @@ IF COL_LENGTH(N'dbo.TblLabResultApproval', N'SaveUser') IS NULL ALTER TABLE [dbo
 --[TblLabResultLineApproval]
 IF OBJECT_ID(N'dbo.TblLabResultLineApproval', N'U') IS NULL CREATE TABLE [dbo].[TblLabResultLineApproval] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ApprovedAt] datetime NULL,
+    [ApprovedAt] datetime2(7) NULL,
     [ApprovedBy] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [EditDate] date NULL,
@@ -3115,7 +3115,7 @@ IF OBJECT_ID(N'dbo.TblLabResultLineApproval', N'U') IS NULL CREATE TABLE [dbo].[
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [ValueID] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblLabResultLineApproval', N'ApprovedAt') IS NULL ALTER TABLE [dbo].[TblLabResultLineApproval] ADD [ApprovedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabResultLineApproval', N'ApprovedAt') IS NULL ALTER TABLE [dbo].[TblLabResultLineApproval] ADD [ApprovedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabResultLineApproval', N'ApprovedBy') IS NULL ALTER TABLE [dbo].[TblLabResultLineApproval] ADD [ApprovedBy] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultLineApproval', N'Del') IS NULL ALTER TABLE [dbo].[TblLabResultLineApproval] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultLineApproval', N'EditDate') IS NULL ALTER TABLE [dbo].[TblLabResultLineApproval] ADD [EditDate] date NULL
@@ -3146,7 +3146,7 @@ IF OBJECT_ID(N'dbo.TblLabResultReport', N'U') IS NULL CREATE TABLE [dbo].[TblLab
     [MedicalServiceID] uniqueidentifier NULL,
     [Method] nvarchar(250) NULL,
     [NarrativeResult] nvarchar(250) NULL,
-    [PublishedAt] datetime NULL,
+    [PublishedAt] datetime2(7) NULL,
     [ReportGroupName] nvarchar(250) NULL,
     [ReportGroupNote] nvarchar(max) NULL,
     [ReportGroupOrder] bigint NULL DEFAULT 0,
@@ -3171,7 +3171,7 @@ IF COL_LENGTH(N'dbo.TblLabResultReport', N'EnteredBy') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'MedicalServiceID') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [MedicalServiceID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'Method') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [Method] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'NarrativeResult') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [NarrativeResult] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblLabResultReport', N'PublishedAt') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [PublishedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabResultReport', N'PublishedAt') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [PublishedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'ReportGroupName') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [ReportGroupName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'ReportGroupNote') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [ReportGroupNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'ReportGroupOrder') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [ReportGroupOrder] bigint NULL DEFAULT 0
@@ -3403,8 +3403,8 @@ IF OBJECT_ID(N'dbo.TblLabSpecimen', N'U') IS NULL CREATE TABLE [dbo].[TblLabSpec
     [EditUser] bigint NULL DEFAULT 0,
     [EiadaNo] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [ReceivedAt] datetime NULL,
-    [RejectedAt] datetime NULL,
+    [ReceivedAt] datetime2(7) NULL,
+    [RejectedAt] datetime2(7) NULL,
     [RejectionReason] nvarchar(max) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -3426,8 +3426,8 @@ IF COL_LENGTH(N'dbo.TblLabSpecimen', N'EditTime') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'EditUser') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [EiadaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [FatoraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabSpecimen', N'ReceivedAt') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [ReceivedAt] datetime NULL
-IF COL_LENGTH(N'dbo.TblLabSpecimen', N'RejectedAt') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [RejectedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabSpecimen', N'ReceivedAt') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [ReceivedAt] datetime2(7) NULL
+IF COL_LENGTH(N'dbo.TblLabSpecimen', N'RejectedAt') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [RejectedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'RejectionReason') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [RejectionReason] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [SaveTime] time(7) NULL
@@ -3531,7 +3531,7 @@ IF COL_LENGTH(N'dbo.TblLabTubeType', N'TubeName') IS NULL ALTER TABLE [dbo].[Tbl
 
 --[TblMainDeviceClaim]
 IF OBJECT_ID(N'dbo.TblMainDeviceClaim', N'U') IS NULL CREATE TABLE [dbo].[TblMainDeviceClaim] (
-    [ClaimedUtc] datetime NULL,
+    [ClaimedUtc] datetime2(7) NULL,
     [DeviceFingerprint] nvarchar(250) NULL,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
@@ -3539,8 +3539,8 @@ IF OBJECT_ID(N'dbo.TblMainDeviceClaim', N'U') IS NULL CREATE TABLE [dbo].[TblMai
     [HostMode] nvarchar(250) NULL,
     [Id] tinyint NULL DEFAULT 0,
     [LastBackupState] bigint NULL DEFAULT 0,
-    [LastBackupUtc] datetime NULL,
-    [LastHeartbeatUtc] datetime NULL,
+    [LastBackupUtc] datetime2(7) NULL,
+    [LastHeartbeatUtc] datetime2(7) NULL,
     [LeaseUntilUtc] datetime NULL,
     [LicenseKind] bigint NULL DEFAULT 0,
     [MachineName] nvarchar(250) NULL,
@@ -3550,7 +3550,7 @@ IF OBJECT_ID(N'dbo.TblMainDeviceClaim', N'U') IS NULL CREATE TABLE [dbo].[TblMai
     [TakeoverRequestedBy] nvarchar(250) NULL,
     [TakeoverRequestedUtc] datetime NULL,
     [WorkersJson] nvarchar(max) NULL)
-IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'ClaimedUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [ClaimedUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'ClaimedUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [ClaimedUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'DeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [DeviceFingerprint] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [EditTime] time(7) NULL
@@ -3558,8 +3558,8 @@ IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'Generation') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'HostMode') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [HostMode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'Id') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [Id] tinyint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LastBackupState') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LastBackupState] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LastBackupUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LastBackupUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LastHeartbeatUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LastHeartbeatUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LastBackupUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LastBackupUtc] datetime2(7) NULL
+IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LastHeartbeatUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LastHeartbeatUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LeaseUntilUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LeaseUntilUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LicenseKind') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LicenseKind] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'MachineName') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [MachineName] nvarchar(250) NULL
@@ -3693,14 +3693,14 @@ IF OBJECT_ID(N'dbo.TblManufacturingOperationAudit', N'U') IS NULL CREATE TABLE [
     [BeforeSnapshot] nvarchar(250) NULL,
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [OccurredAt] datetime NULL,
+    [OccurredAt] datetime2(7) NULL,
     [Operation] nvarchar(16) NULL,
     [UserID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'AfterSnapshot') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [AfterSnapshot] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'BeforeSnapshot') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [BeforeSnapshot] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [FatoraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'OccurredAt') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [OccurredAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'OccurredAt') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [OccurredAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'Operation') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [Operation] nvarchar(16) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'UserID') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [UserID] bigint NULL DEFAULT 0
 
@@ -3710,9 +3710,9 @@ IF OBJECT_ID(N'dbo.TblManufacturingReviewOccurrence', N'U') IS NULL CREATE TABLE
     [CreatedAt] datetime2 NULL,
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [ReadAt] datetime NULL,
+    [ReadAt] datetime2(7) NULL,
     [ReasonCodes] nvarchar(250) NULL,
-    [RecipientDoneAt] datetime NULL,
+    [RecipientDoneAt] datetime2(7) NULL,
     [ReminderID] bigint NULL DEFAULT 0,
     [RequestedBy] nvarchar(250) NULL,
     [SourceRevision] nvarchar(250) NULL,
@@ -3720,9 +3720,9 @@ IF OBJECT_ID(N'dbo.TblManufacturingReviewOccurrence', N'U') IS NULL CREATE TABLE
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'CreatedAt') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [CreatedAt] datetime2 NULL
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [FatoraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'ReadAt') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [ReadAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'ReadAt') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [ReadAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'ReasonCodes') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [ReasonCodes] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'RecipientDoneAt') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [RecipientDoneAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'RecipientDoneAt') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [RecipientDoneAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'ReminderID') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [ReminderID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'RequestedBy') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [RequestedBy] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'SourceRevision') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [SourceRevision] nvarchar(250) NULL
@@ -3733,18 +3733,38 @@ IF OBJECT_ID(N'dbo.TblManufacturingSourceRevision', N'U') IS NULL CREATE TABLE [
     [RevisionID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ChildDocumentType] bigint NULL DEFAULT 0,
     [ChildFatoraID] bigint NULL DEFAULT 0,
+    [CreatedAt] datetime2(7) NULL,
+    [CreatedBy] bigint NULL DEFAULT 0,
+    [CreateKey] nvarchar(64) NULL,
     [LogicalOrderMovementID] bigint NULL DEFAULT 0,
     [ParentDocumentType] bigint NULL DEFAULT 0,
     [ParentFatoraID] bigint NULL DEFAULT 0,
+    [ParentSnapshot] nvarchar(max) NULL,
     [RootDocumentType] bigint NULL DEFAULT 0,
     [RootFatoraID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ChildDocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ChildDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ChildFatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ChildFatoraID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'CreatedAt') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [CreatedAt] datetime2(7) NULL
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'CreatedBy') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [CreatedBy] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'CreateKey') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [CreateKey] nvarchar(64) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'LogicalOrderMovementID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [LogicalOrderMovementID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ParentDocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ParentDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ParentFatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ParentFatoraID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ParentSnapshot') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ParentSnapshot] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'RootDocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [RootDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'RootFatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [RootFatoraID] bigint NULL DEFAULT 0
+
+--[TblManufacturingSourceRevisionRow]
+IF OBJECT_ID(N'dbo.TblManufacturingSourceRevisionRow', N'U') IS NULL CREATE TABLE [dbo].[TblManufacturingSourceRevisionRow] (
+    [RevisionRowID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ChildMovementID] bigint NULL DEFAULT 0,
+    [LogicalOrderMovementID] bigint NULL DEFAULT 0,
+    [ParentMovementID] bigint NULL DEFAULT 0,
+    [RevisionID] bigint NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevisionRow', N'ChildMovementID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevisionRow] ADD [ChildMovementID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevisionRow', N'LogicalOrderMovementID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevisionRow] ADD [LogicalOrderMovementID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevisionRow', N'ParentMovementID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevisionRow] ADD [ParentMovementID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevisionRow', N'RevisionID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevisionRow] ADD [RevisionID] bigint NULL DEFAULT 0
 
 --[TblMarbleAccrual]
 IF OBJECT_ID(N'dbo.TblMarbleAccrual', N'U') IS NULL CREATE TABLE [dbo].[TblMarbleAccrual] (
@@ -4195,7 +4215,7 @@ IF OBJECT_ID(N'dbo.TblMedicalNursingNote', N'U') IS NULL CREATE TABLE [dbo].[Tbl
     [BloodPressure] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [EnterNo] bigint NULL DEFAULT 0,
-    [NoteAt] datetime NULL,
+    [NoteAt] datetime2(7) NULL,
     [NoteText] nvarchar(max) NULL,
     [NurseUser] nvarchar(250) NULL,
     [Oxygen] nvarchar(250) NULL,
@@ -4209,7 +4229,7 @@ IF OBJECT_ID(N'dbo.TblMedicalNursingNote', N'U') IS NULL CREATE TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'BloodPressure') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [BloodPressure] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'Del') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'EnterNo') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [EnterNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'NoteAt') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [NoteAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'NoteAt') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [NoteAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'NoteText') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [NoteText] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'NurseUser') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [NurseUser] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'Oxygen') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [Oxygen] nvarchar(250) NULL
@@ -5327,7 +5347,7 @@ IF COL_LENGTH(N'dbo.TblProjectItem', N'SortOrder') IS NULL ALTER TABLE [dbo].[Tb
 --[TblPurchaseVariance]
 IF OBJECT_ID(N'dbo.TblPurchaseVariance', N'U') IS NULL CREATE TABLE [dbo].[TblPurchaseVariance] (
     [VarianceID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AcceptedAt] datetime NULL,
+    [AcceptedAt] datetime2(7) NULL,
     [AcceptedBy] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
@@ -5354,7 +5374,7 @@ IF OBJECT_ID(N'dbo.TblPurchaseVariance', N'U') IS NULL CREATE TABLE [dbo].[TblPu
     [TolerancePercent] decimal(18,3) NULL DEFAULT 0,
     [VarianceKind] bigint NULL DEFAULT 0,
     [WithinTolerance] decimal(18,3) NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'AcceptedAt') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [AcceptedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'AcceptedAt') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [AcceptedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'AcceptedBy') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [AcceptedBy] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'Del') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [DeleteDate] date NULL
@@ -5528,11 +5548,11 @@ IF OBJECT_ID(N'dbo.TblReminder', N'U') IS NULL CREATE TABLE [dbo].[TblReminder] 
     [ChStoreOrders] bit NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [EventAt] datetime NULL,
-    [FireAt] datetime NULL,
+    [FireAt] datetime2(7) NULL,
     [GroupNo] bigint NULL DEFAULT 0,
     [LeadMinutes] int NULL DEFAULT 0,
-    [RecipientDoneAt] datetime NULL,
-    [RecipientReadAt] datetime NULL,
+    [RecipientDoneAt] datetime2(7) NULL,
+    [RecipientReadAt] datetime2(7) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -5549,11 +5569,11 @@ IF COL_LENGTH(N'dbo.TblReminder', N'AlertText') IS NULL ALTER TABLE [dbo].[TblRe
 IF COL_LENGTH(N'dbo.TblReminder', N'ChStoreOrders') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [ChStoreOrders] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblReminder', N'Del') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblReminder', N'EventAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [EventAt] datetime NULL
-IF COL_LENGTH(N'dbo.TblReminder', N'FireAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [FireAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblReminder', N'FireAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [FireAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'GroupNo') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [GroupNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblReminder', N'LeadMinutes') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [LeadMinutes] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblReminder', N'RecipientDoneAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [RecipientDoneAt] datetime NULL
-IF COL_LENGTH(N'dbo.TblReminder', N'RecipientReadAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [RecipientReadAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblReminder', N'RecipientDoneAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [RecipientDoneAt] datetime2(7) NULL
+IF COL_LENGTH(N'dbo.TblReminder', N'RecipientReadAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [RecipientReadAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -5822,7 +5842,7 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [KmiaPay] decimal(18,3) NULL DEFAULT 0,
     [KmiaShra] decimal(18,3) NULL DEFAULT 0,
     [LoanTo] nvarchar(250) NULL,
-    [LoanUtc] datetime NULL,
+    [LoanUtc] datetime2(7) NULL,
     [Name] nvarchar(250) NULL,
     [NewAfterSave] bit NULL DEFAULT 0,
     [NextNumber] bigint NULL DEFAULT 0,
@@ -5939,7 +5959,7 @@ IF COL_LENGTH(N'dbo.TblSheet', N'KhazenaID') IS NULL ALTER TABLE [dbo].[TblSheet
 IF COL_LENGTH(N'dbo.TblSheet', N'KmiaPay') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [KmiaPay] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'KmiaShra') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [KmiaShra] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'LoanTo') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [LoanTo] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSheet', N'LoanUtc') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [LoanUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'LoanUtc') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [LoanUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'Name') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'NewAfterSave') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NewAfterSave] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'NextNumber') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NextNumber] bigint NULL DEFAULT 0
@@ -6188,7 +6208,7 @@ IF OBJECT_ID(N'dbo.TblStoreOrderNotice', N'U') IS NULL CREATE TABLE [dbo].[TblSt
     [ConnectorID] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [OrderID] bigint NULL DEFAULT 0,
-    [ReceivedAtUtc] datetime NULL,
+    [ReceivedAtUtc] datetime2(7) NULL,
     [RequestID] uniqueidentifier NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -6196,7 +6216,7 @@ IF OBJECT_ID(N'dbo.TblStoreOrderNotice', N'U') IS NULL CREATE TABLE [dbo].[TblSt
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'ConnectorID') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [ConnectorID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'Del') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'OrderID') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [OrderID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'ReceivedAtUtc') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [ReceivedAtUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'ReceivedAtUtc') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [ReceivedAtUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'RequestID') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [RequestID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [SaveTime] time(7) NULL
@@ -6206,9 +6226,9 @@ IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'SaveUser') IS NULL ALTER TABLE [dbo]
 IF OBJECT_ID(N'dbo.TblStoreOrderNoticeEpoch', N'U') IS NULL CREATE TABLE [dbo].[TblStoreOrderNoticeEpoch] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
-    [StartedAtUtc] datetime NULL)
+    [StartedAtUtc] datetime2(7) NULL)
 IF COL_LENGTH(N'dbo.TblStoreOrderNoticeEpoch', N'Del') IS NULL ALTER TABLE [dbo].[TblStoreOrderNoticeEpoch] ADD [Del] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblStoreOrderNoticeEpoch', N'StartedAtUtc') IS NULL ALTER TABLE [dbo].[TblStoreOrderNoticeEpoch] ADD [StartedAtUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblStoreOrderNoticeEpoch', N'StartedAtUtc') IS NULL ALTER TABLE [dbo].[TblStoreOrderNoticeEpoch] ADD [StartedAtUtc] datetime2(7) NULL
 
 --[TblSubLedgerControl]
 IF OBJECT_ID(N'dbo.TblSubLedgerControl', N'U') IS NULL CREATE TABLE [dbo].[TblSubLedgerControl] (
@@ -6399,7 +6419,7 @@ IF OBJECT_ID(N'dbo.TblTelegramBotUser', N'U') IS NULL CREATE TABLE [dbo].[TblTel
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
-    [FirstSeenAt] datetime NULL,
+    [FirstSeenAt] datetime2(7) NULL,
     [LastLoginAt] datetime NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -6414,7 +6434,7 @@ IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'DisplayName') IS NULL ALTER TABLE [db
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'EditDate') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'EditTime') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'EditUser') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [EditUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'FirstSeenAt') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [FirstSeenAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'FirstSeenAt') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [FirstSeenAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'LastLoginAt') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [LastLoginAt] datetime NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [SaveTime] time(7) NULL
@@ -6439,7 +6459,7 @@ IF OBJECT_ID(N'dbo.TblTelegramConversation', N'U') IS NULL CREATE TABLE [dbo].[T
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
-    [StartedAt] datetime NULL,
+    [StartedAt] datetime2(7) NULL,
     [Status] nvarchar(250) NULL,
     [SummaryUpToMessageID] bigint NULL DEFAULT 0,
     [TelegramUserId] bigint NULL DEFAULT 0,
@@ -6458,7 +6478,7 @@ IF COL_LENGTH(N'dbo.TblTelegramConversation', N'RollingSummary') IS NULL ALTER T
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [SaveUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTelegramConversation', N'StartedAt') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [StartedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblTelegramConversation', N'StartedAt') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [StartedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'Status') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [Status] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'SummaryUpToMessageID') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [SummaryUpToMessageID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'TelegramUserId') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [TelegramUserId] bigint NULL DEFAULT 0
@@ -7199,7 +7219,7 @@ IF OBJECT_ID(N'dbo.TblVelratoServiceJobKind', N'U') IS NULL CREATE TABLE [dbo].[
     [Kind] nvarchar(250) NULL,
     [LastResult] nvarchar(250) NULL,
     [LastRunUtc] datetime NULL,
-    [NextRunUtc] datetime NULL)
+    [NextRunUtc] datetime2(7) NULL)
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'AllowedHourFrom') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [AllowedHourFrom] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'AllowedHourTo') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [AllowedHourTo] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Caption') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Caption] nvarchar(250) NULL
@@ -7212,7 +7232,7 @@ IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'IntervalMinutes') IS NULL ALTER
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Kind') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Kind] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'LastResult') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [LastResult] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'LastRunUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [LastRunUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'NextRunUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [NextRunUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'NextRunUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [NextRunUtc] datetime2(7) NULL
 
 --[TblVelratoServiceJobWorker]
 IF OBJECT_ID(N'dbo.TblVelratoServiceJobWorker', N'U') IS NULL CREATE TABLE [dbo].[TblVelratoServiceJobWorker] (
@@ -7335,7 +7355,7 @@ IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'UpdatedByUser') IS NULL ALTER 
 IF OBJECT_ID(N'dbo.TblWhatsAppBatch', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppBatch] (
     [BatchId] bigint NULL DEFAULT 0,
     [CancellationRequested] bigint NULL DEFAULT 0,
-    [CompletedUtc] datetime NULL,
+    [CompletedUtc] datetime2(7) NULL,
     [CreatedBy] nvarchar(100) NULL,
     [CreatedDeviceFingerprint] nvarchar(250) NULL,
     [CreatedUtc] datetime2 NULL,
@@ -7352,7 +7372,7 @@ IF OBJECT_ID(N'dbo.TblWhatsAppBatch', N'U') IS NULL CREATE TABLE [dbo].[TblWhats
     [ValidateNumbers] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'BatchId') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [BatchId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CancellationRequested') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CancellationRequested] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CompletedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CompletedUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CompletedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CompletedUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CreatedBy') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CreatedBy] nvarchar(100) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CreatedDeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CreatedDeviceFingerprint] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CreatedUtc] datetime2 NULL
@@ -7373,10 +7393,10 @@ IF OBJECT_ID(N'dbo.TblWhatsAppConsent', N'U') IS NULL CREATE TABLE [dbo].[TblWha
     [ConsentId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AccountId] bigint NULL DEFAULT 0,
     [ConsentStatus] nvarchar(250) NULL,
-    [CreatedAtUtc] datetime NULL,
+    [CreatedAtUtc] datetime2(7) NULL,
     [CreatedByUser] nvarchar(250) NULL,
     [Evidence] nvarchar(250) NULL,
-    [EvidenceAtUtc] datetime NULL,
+    [EvidenceAtUtc] datetime2(7) NULL,
     [RecipientE164] nvarchar(250) NULL,
     [RowVersion] rowversion NOT NULL,
     [Source] nvarchar(250) NULL,
@@ -7384,10 +7404,10 @@ IF OBJECT_ID(N'dbo.TblWhatsAppConsent', N'U') IS NULL CREATE TABLE [dbo].[TblWha
     [UpdatedByUser] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'AccountId') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [AccountId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'ConsentStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [ConsentStatus] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'CreatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [CreatedAtUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'CreatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [CreatedAtUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'CreatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [CreatedByUser] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'Evidence') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [Evidence] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'EvidenceAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [EvidenceAtUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'EvidenceAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [EvidenceAtUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'RecipientE164') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [RecipientE164] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [RowVersion] rowversion NOT NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'Source') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [Source] nvarchar(250) NULL
@@ -7398,7 +7418,7 @@ IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'UpdatedByUser') IS NULL ALTER TABLE [
 IF OBJECT_ID(N'dbo.TblWhatsAppDeviceConfig', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppDeviceConfig] (
     [DeviceConfigId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ConnectedNumber] bigint NULL DEFAULT 0,
-    [CreatedAtUtc] datetime NULL,
+    [CreatedAtUtc] datetime2(7) NULL,
     [CreatedByUser] nvarchar(250) NULL,
     [DeviceFingerprint] nvarchar(250) NULL,
     [DeviceMode] bigint NULL DEFAULT 0,
@@ -7417,7 +7437,7 @@ IF OBJECT_ID(N'dbo.TblWhatsAppDeviceConfig', N'U') IS NULL CREATE TABLE [dbo].[T
     [WorkerLeaseOwner] nvarchar(250) NULL,
     [WorkerLeaseToken] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'ConnectedNumber') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [ConnectedNumber] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'CreatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [CreatedAtUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'CreatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [CreatedAtUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'CreatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [CreatedByUser] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'DeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [DeviceFingerprint] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'DeviceMode') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [DeviceMode] bigint NULL DEFAULT 0
@@ -7440,7 +7460,7 @@ IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'WorkerLeaseToken') IS NULL ALTER
 IF OBJECT_ID(N'dbo.TblWhatsAppMediaBlob', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppMediaBlob] (
     [MediaBlobId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [BatchId] bigint NULL DEFAULT 0,
-    [CompletedUtc] datetime NULL,
+    [CompletedUtc] datetime2(7) NULL,
     [MimeType] bigint NULL DEFAULT 0,
     [RetainUntilUtc] datetime NULL,
     [SafeFileName] nvarchar(250) NULL,
@@ -7449,7 +7469,7 @@ IF OBJECT_ID(N'dbo.TblWhatsAppMediaBlob', N'U') IS NULL CREATE TABLE [dbo].[TblW
     [Status] nvarchar(250) NULL,
     [TemporaryBytes] varbinary(max) NULL)
 IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'BatchId') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [BatchId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'CompletedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [CompletedUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'CompletedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [CompletedUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'MimeType') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [MimeType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'RetainUntilUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [RetainUntilUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'SafeFileName') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [SafeFileName] nvarchar(250) NULL
@@ -7465,10 +7485,10 @@ IF OBJECT_ID(N'dbo.TblWhatsAppOutbox', N'U') IS NULL CREATE TABLE [dbo].[TblWhat
     [AttemptCount] int NULL DEFAULT 0,
     [BatchId] bigint NULL DEFAULT 0,
     [CancellationRequested] nvarchar(250) NULL,
-    [CancellationRequestedAtUtc] datetime NULL,
+    [CancellationRequestedAtUtc] datetime2(7) NULL,
     [CancellationRequestedByUser] nvarchar(250) NULL,
     [CompletedAtUtc] datetime NULL,
-    [CreatedAtUtc] datetime NULL,
+    [CreatedAtUtc] datetime2(7) NULL,
     [CreatedByUser] nvarchar(250) NULL,
     [CreatedDeviceFingerprint] nvarchar(250) NULL,
     [CreatedUtc] datetime2 NULL,
@@ -7480,7 +7500,7 @@ IF OBJECT_ID(N'dbo.TblWhatsAppOutbox', N'U') IS NULL CREATE TABLE [dbo].[TblWhat
     [JobStatus] decimal(18,3) NULL DEFAULT 0,
     [MessageKind] bigint NULL DEFAULT 0,
     [MessageText] nvarchar(max) NULL,
-    [NextAttemptAtUtc] datetime NULL,
+    [NextAttemptAtUtc] datetime2(7) NULL,
     [ProviderMessageId] bigint NULL DEFAULT 0,
     [ProviderStatus] nvarchar(250) NULL,
     [RecipientE164] nvarchar(250) NULL,
@@ -7495,10 +7515,10 @@ IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'AssignedDispatcherFingerprint') IS NUL
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'AttemptCount') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [AttemptCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'BatchId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [BatchId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CancellationRequested') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CancellationRequested] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CancellationRequestedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CancellationRequestedAtUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CancellationRequestedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CancellationRequestedAtUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CancellationRequestedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CancellationRequestedByUser] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CompletedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CompletedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CreatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CreatedAtUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CreatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CreatedAtUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CreatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CreatedByUser] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CreatedDeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CreatedDeviceFingerprint] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CreatedUtc] datetime2 NULL
@@ -7510,7 +7530,7 @@ IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'JobLeaseToken') IS NULL ALTER TABLE [d
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'JobStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [JobStatus] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'MessageKind') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [MessageKind] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'MessageText') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [MessageText] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'NextAttemptAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [NextAttemptAtUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'NextAttemptAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [NextAttemptAtUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'ProviderMessageId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [ProviderMessageId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'ProviderStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [ProviderStatus] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'RecipientE164') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [RecipientE164] nvarchar(250) NULL
@@ -7529,7 +7549,7 @@ IF OBJECT_ID(N'dbo.TblWhatsAppOutboxAttachment', N'U') IS NULL CREATE TABLE [dbo
     [MediaBlobId] bigint NULL DEFAULT 0,
     [MimeType] bigint NULL DEFAULT 0,
     [OutboxId] bigint NULL DEFAULT 0,
-    [PurgedAtUtc] datetime NULL,
+    [PurgedAtUtc] datetime2(7) NULL,
     [RetainUntilUtc] datetime NULL,
     [SafeFileName] nvarchar(250) NULL,
     [Sha256] nvarchar(250) NULL,
@@ -7539,7 +7559,7 @@ IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'AttachmentKind') IS NULL ALT
 IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'MediaBlobId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [MediaBlobId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'MimeType') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [MimeType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'OutboxId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [OutboxId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'PurgedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [PurgedAtUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'PurgedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [PurgedAtUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'RetainUntilUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [RetainUntilUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'SafeFileName') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [SafeFileName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'Sha256') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [Sha256] nvarchar(250) NULL

@@ -271,7 +271,7 @@ CREATE TABLE [dbo].[TblCrmActivity] (
     [Archived] nvarchar(250) NULL,
     [AssignedBy] bigint NULL DEFAULT 0,
     [AssignedUtc] datetime NULL,
-    [CompletedUtc] datetime NULL,
+    [CompletedUtc] datetime2(7) NULL,
     [DealId] bigint NULL DEFAULT 0,
     [DueDate] datetime NULL,
     [Name] nvarchar(250) NULL,
@@ -348,7 +348,7 @@ CREATE TABLE [dbo].[TblCrmEvent] (
     [Details] nvarchar(max) NULL,
     [EntityId] bigint NULL DEFAULT 0,
     [EntityKind] nvarchar(250) NULL,
-    [OccurredUtc] datetime NULL,
+    [OccurredUtc] datetime2(7) NULL,
     [PartyId] bigint NULL DEFAULT 0,
     [UserNo] bigint NULL DEFAULT 0
 )
@@ -442,7 +442,7 @@ CREATE TABLE [dbo].[TblCrmVisit] (
     [CheckOutAccuracy] decimal(18,8) NULL DEFAULT 0,
     [CheckOutLat] decimal(18,8) NULL DEFAULT 0,
     [CheckOutLng] decimal(18,8) NULL DEFAULT 0,
-    [CheckOutUtc] datetime NULL,
+    [CheckOutUtc] datetime2(7) NULL,
     [DistanceMeters] decimal(18,3) NULL DEFAULT 0,
     [Notes] nvarchar(max) NULL,
     [PartyId] bigint NULL DEFAULT 0,
@@ -1298,7 +1298,7 @@ CREATE TABLE [dbo].[TblInventoryRevaluationAudit] (
     [MovementID] bigint NULL DEFAULT 0,
     [NewCostTotal] decimal(18,3) NULL DEFAULT 0,
     [NewUnitCost] decimal(18,3) NULL DEFAULT 0,
-    [OccurredAt] datetime NULL,
+    [OccurredAt] datetime2(7) NULL,
     [OldCostTotal] decimal(18,3) NULL DEFAULT 0,
     [OldUnitCost] decimal(18,3) NULL DEFAULT 0,
     [TriggerDocumentType] bigint NULL DEFAULT 0,
@@ -1601,7 +1601,7 @@ CREATE TABLE [dbo].[TblLabDeviceMessage] (
     [ProcessingID] bigint NULL DEFAULT 0,
     [RawHash] nvarchar(250) NULL,
     [RawText] nvarchar(max) NULL,
-    [ReceivedAt] datetime NULL,
+    [ReceivedAt] datetime2(7) NULL,
     [RemoteIp] nvarchar(250) NULL,
     [SampleID] bigint NULL DEFAULT 0,
     [Status] nvarchar(250) NULL,
@@ -1611,7 +1611,7 @@ GO
 
 CREATE TABLE [dbo].[TblLabDeviceResult] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AnalyzedAt] datetime NULL,
+    [AnalyzedAt] datetime2(7) NULL,
     [AppliedReportID] bigint NULL DEFAULT 0,
     [ConvertedValue] decimal(18,3) NULL DEFAULT 0,
     [DeviceCode] nvarchar(250) NULL,
@@ -1736,7 +1736,7 @@ CREATE TABLE [dbo].[TblLabQcRecord] (
     [Passed] nvarchar(250) NULL,
     [ProfileID] bigint NULL DEFAULT 0,
     [ReagentLotID] bigint NULL DEFAULT 0,
-    [RunAt] datetime NULL,
+    [RunAt] datetime2(7) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -1793,7 +1793,7 @@ GO
 
 CREATE TABLE [dbo].[TblLabResultApproval] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ApprovedAt] datetime NULL,
+    [ApprovedAt] datetime2(7) NULL,
     [ApprovedBy] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [EditDate] date NULL,
@@ -1814,7 +1814,7 @@ GO
 
 CREATE TABLE [dbo].[TblLabResultLineApproval] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ApprovedAt] datetime NULL,
+    [ApprovedAt] datetime2(7) NULL,
     [ApprovedBy] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [EditDate] date NULL,
@@ -1846,7 +1846,7 @@ CREATE TABLE [dbo].[TblLabResultReport] (
     [MedicalServiceID] uniqueidentifier NULL,
     [Method] nvarchar(250) NULL,
     [NarrativeResult] nvarchar(250) NULL,
-    [PublishedAt] datetime NULL,
+    [PublishedAt] datetime2(7) NULL,
     [ReportGroupName] nvarchar(250) NULL,
     [ReportGroupNote] nvarchar(max) NULL,
     [ReportGroupOrder] bigint NULL DEFAULT 0,
@@ -1995,8 +1995,8 @@ CREATE TABLE [dbo].[TblLabSpecimen] (
     [EditUser] bigint NULL DEFAULT 0,
     [EiadaNo] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [ReceivedAt] datetime NULL,
-    [RejectedAt] datetime NULL,
+    [ReceivedAt] datetime2(7) NULL,
+    [RejectedAt] datetime2(7) NULL,
     [RejectionReason] nvarchar(max) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -2067,7 +2067,7 @@ CREATE TABLE [dbo].[TblLabTubeType] (
 GO
 
 CREATE TABLE [dbo].[TblMainDeviceClaim] (
-    [ClaimedUtc] datetime NULL,
+    [ClaimedUtc] datetime2(7) NULL,
     [DeviceFingerprint] nvarchar(250) NULL,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
@@ -2075,8 +2075,8 @@ CREATE TABLE [dbo].[TblMainDeviceClaim] (
     [HostMode] nvarchar(250) NULL,
     [Id] tinyint NULL DEFAULT 0,
     [LastBackupState] bigint NULL DEFAULT 0,
-    [LastBackupUtc] datetime NULL,
-    [LastHeartbeatUtc] datetime NULL,
+    [LastBackupUtc] datetime2(7) NULL,
+    [LastHeartbeatUtc] datetime2(7) NULL,
     [LeaseUntilUtc] datetime NULL,
     [LicenseKind] bigint NULL DEFAULT 0,
     [MachineName] nvarchar(250) NULL,
@@ -2169,7 +2169,7 @@ CREATE TABLE [dbo].[TblManufacturingOperationAudit] (
     [BeforeSnapshot] nvarchar(250) NULL,
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [OccurredAt] datetime NULL,
+    [OccurredAt] datetime2(7) NULL,
     [Operation] nvarchar(16) NULL,
     [UserID] bigint NULL DEFAULT 0
 )
@@ -2180,9 +2180,9 @@ CREATE TABLE [dbo].[TblManufacturingReviewOccurrence] (
     [CreatedAt] datetime2 NULL,
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [ReadAt] datetime NULL,
+    [ReadAt] datetime2(7) NULL,
     [ReasonCodes] nvarchar(250) NULL,
-    [RecipientDoneAt] datetime NULL,
+    [RecipientDoneAt] datetime2(7) NULL,
     [ReminderID] bigint NULL DEFAULT 0,
     [RequestedBy] nvarchar(250) NULL,
     [SourceRevision] nvarchar(250) NULL,
@@ -2194,11 +2194,24 @@ CREATE TABLE [dbo].[TblManufacturingSourceRevision] (
     [RevisionID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ChildDocumentType] bigint NULL DEFAULT 0,
     [ChildFatoraID] bigint NULL DEFAULT 0,
+    [CreatedAt] datetime2(7) NULL,
+    [CreatedBy] bigint NULL DEFAULT 0,
+    [CreateKey] nvarchar(64) NULL,
     [LogicalOrderMovementID] bigint NULL DEFAULT 0,
     [ParentDocumentType] bigint NULL DEFAULT 0,
     [ParentFatoraID] bigint NULL DEFAULT 0,
+    [ParentSnapshot] nvarchar(max) NULL,
     [RootDocumentType] bigint NULL DEFAULT 0,
     [RootFatoraID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblManufacturingSourceRevisionRow] (
+    [RevisionRowID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ChildMovementID] bigint NULL DEFAULT 0,
+    [LogicalOrderMovementID] bigint NULL DEFAULT 0,
+    [ParentMovementID] bigint NULL DEFAULT 0,
+    [RevisionID] bigint NULL DEFAULT 0
 )
 GO
 
@@ -2458,7 +2471,7 @@ CREATE TABLE [dbo].[TblMedicalNursingNote] (
     [BloodPressure] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [EnterNo] bigint NULL DEFAULT 0,
-    [NoteAt] datetime NULL,
+    [NoteAt] datetime2(7) NULL,
     [NoteText] nvarchar(max) NULL,
     [NurseUser] nvarchar(250) NULL,
     [Oxygen] nvarchar(250) NULL,
@@ -3107,7 +3120,7 @@ GO
 
 CREATE TABLE [dbo].[TblPurchaseVariance] (
     [VarianceID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AcceptedAt] datetime NULL,
+    [AcceptedAt] datetime2(7) NULL,
     [AcceptedBy] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
@@ -3219,11 +3232,11 @@ CREATE TABLE [dbo].[TblReminder] (
     [ChStoreOrders] bit NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [EventAt] datetime NULL,
-    [FireAt] datetime NULL,
+    [FireAt] datetime2(7) NULL,
     [GroupNo] bigint NULL DEFAULT 0,
     [LeadMinutes] int NULL DEFAULT 0,
-    [RecipientDoneAt] datetime NULL,
-    [RecipientReadAt] datetime NULL,
+    [RecipientDoneAt] datetime2(7) NULL,
+    [RecipientReadAt] datetime2(7) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -3694,7 +3707,7 @@ CREATE TABLE [dbo].[TblSheet] (
     [KmiaPay] decimal(18,3) NULL DEFAULT 0,
     [KmiaShra] decimal(18,3) NULL DEFAULT 0,
     [LoanTo] nvarchar(250) NULL,
-    [LoanUtc] datetime NULL,
+    [LoanUtc] datetime2(7) NULL,
     [Name] nvarchar(250) NULL,
     [NewAfterSave] bit NULL DEFAULT 0,
     [NextNumber] bigint NULL DEFAULT 0,
@@ -3879,7 +3892,7 @@ CREATE TABLE [dbo].[TblStoreOrderNotice] (
     [ConnectorID] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [OrderID] bigint NULL DEFAULT 0,
-    [ReceivedAtUtc] datetime NULL,
+    [ReceivedAtUtc] datetime2(7) NULL,
     [RequestID] uniqueidentifier NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -3890,7 +3903,7 @@ GO
 CREATE TABLE [dbo].[TblStoreOrderNoticeEpoch] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
-    [StartedAtUtc] datetime NULL
+    [StartedAtUtc] datetime2(7) NULL
 )
 GO
 
@@ -4011,7 +4024,7 @@ CREATE TABLE [dbo].[TblTelegramBotUser] (
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
-    [FirstSeenAt] datetime NULL,
+    [FirstSeenAt] datetime2(7) NULL,
     [LastLoginAt] datetime NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -4037,7 +4050,7 @@ CREATE TABLE [dbo].[TblTelegramConversation] (
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
-    [StartedAt] datetime NULL,
+    [StartedAt] datetime2(7) NULL,
     [Status] nvarchar(250) NULL,
     [SummaryUpToMessageID] bigint NULL DEFAULT 0,
     [TelegramUserId] bigint NULL DEFAULT 0,
@@ -4471,7 +4484,7 @@ CREATE TABLE [dbo].[TblVelratoServiceJobKind] (
     [Kind] nvarchar(250) NULL,
     [LastResult] nvarchar(250) NULL,
     [LastRunUtc] datetime NULL,
-    [NextRunUtc] datetime NULL
+    [NextRunUtc] datetime2(7) NULL
 )
 GO
 
@@ -4554,7 +4567,7 @@ GO
 CREATE TABLE [dbo].[TblWhatsAppBatch] (
     [BatchId] bigint NULL DEFAULT 0,
     [CancellationRequested] bigint NULL DEFAULT 0,
-    [CompletedUtc] datetime NULL,
+    [CompletedUtc] datetime2(7) NULL,
     [CreatedBy] nvarchar(100) NULL,
     [CreatedDeviceFingerprint] nvarchar(250) NULL,
     [CreatedUtc] datetime2 NULL,
@@ -4576,10 +4589,10 @@ CREATE TABLE [dbo].[TblWhatsAppConsent] (
     [ConsentId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AccountId] bigint NULL DEFAULT 0,
     [ConsentStatus] nvarchar(250) NULL,
-    [CreatedAtUtc] datetime NULL,
+    [CreatedAtUtc] datetime2(7) NULL,
     [CreatedByUser] nvarchar(250) NULL,
     [Evidence] nvarchar(250) NULL,
-    [EvidenceAtUtc] datetime NULL,
+    [EvidenceAtUtc] datetime2(7) NULL,
     [RecipientE164] nvarchar(250) NULL,
     [RowVersion] rowversion NOT NULL,
     [Source] nvarchar(250) NULL,
@@ -4591,7 +4604,7 @@ GO
 CREATE TABLE [dbo].[TblWhatsAppDeviceConfig] (
     [DeviceConfigId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ConnectedNumber] bigint NULL DEFAULT 0,
-    [CreatedAtUtc] datetime NULL,
+    [CreatedAtUtc] datetime2(7) NULL,
     [CreatedByUser] nvarchar(250) NULL,
     [DeviceFingerprint] nvarchar(250) NULL,
     [DeviceMode] bigint NULL DEFAULT 0,
@@ -4615,7 +4628,7 @@ GO
 CREATE TABLE [dbo].[TblWhatsAppMediaBlob] (
     [MediaBlobId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [BatchId] bigint NULL DEFAULT 0,
-    [CompletedUtc] datetime NULL,
+    [CompletedUtc] datetime2(7) NULL,
     [MimeType] bigint NULL DEFAULT 0,
     [RetainUntilUtc] datetime NULL,
     [SafeFileName] nvarchar(250) NULL,
@@ -4632,10 +4645,10 @@ CREATE TABLE [dbo].[TblWhatsAppOutbox] (
     [AttemptCount] int NULL DEFAULT 0,
     [BatchId] bigint NULL DEFAULT 0,
     [CancellationRequested] nvarchar(250) NULL,
-    [CancellationRequestedAtUtc] datetime NULL,
+    [CancellationRequestedAtUtc] datetime2(7) NULL,
     [CancellationRequestedByUser] nvarchar(250) NULL,
     [CompletedAtUtc] datetime NULL,
-    [CreatedAtUtc] datetime NULL,
+    [CreatedAtUtc] datetime2(7) NULL,
     [CreatedByUser] nvarchar(250) NULL,
     [CreatedDeviceFingerprint] nvarchar(250) NULL,
     [CreatedUtc] datetime2 NULL,
@@ -4647,7 +4660,7 @@ CREATE TABLE [dbo].[TblWhatsAppOutbox] (
     [JobStatus] decimal(18,3) NULL DEFAULT 0,
     [MessageKind] bigint NULL DEFAULT 0,
     [MessageText] nvarchar(max) NULL,
-    [NextAttemptAtUtc] datetime NULL,
+    [NextAttemptAtUtc] datetime2(7) NULL,
     [ProviderMessageId] bigint NULL DEFAULT 0,
     [ProviderStatus] nvarchar(250) NULL,
     [RecipientE164] nvarchar(250) NULL,
@@ -4667,7 +4680,7 @@ CREATE TABLE [dbo].[TblWhatsAppOutboxAttachment] (
     [MediaBlobId] bigint NULL DEFAULT 0,
     [MimeType] bigint NULL DEFAULT 0,
     [OutboxId] bigint NULL DEFAULT 0,
-    [PurgedAtUtc] datetime NULL,
+    [PurgedAtUtc] datetime2(7) NULL,
     [RetainUntilUtc] datetime NULL,
     [SafeFileName] nvarchar(250) NULL,
     [Sha256] nvarchar(250) NULL,
