@@ -5830,7 +5830,7 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [FatoraEntajStoreID] bigint NULL DEFAULT 0,
     [FatoraMandobSarNisba] decimal(18,3) NULL DEFAULT 0,
     [FatoraNaqdyAjel] nvarchar(250) NULL,
-    [FatoraSarType] bigint NULL DEFAULT 0,
+    [FatoraSarType] nvarchar(250) NULL,
     [FatoraStoreID] bigint NULL DEFAULT 0,
     [FatoraTreeCostID] bigint NULL DEFAULT 0,
     [FatoraTreeID_Mandob] bigint NULL DEFAULT 0,
@@ -5854,7 +5854,7 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [OpeningCash] decimal(18,3) NULL DEFAULT 0,
     [OrderWorkflow] decimal(18,3) NULL DEFAULT 0,
     [Padding] nvarchar(250) NULL,
-    [PaperType] bigint NULL DEFAULT 0,
+    [PaperType] nvarchar(250) NULL,
     [Prefix] nvarchar(250) NULL,
     [PrintAfterSave] bit NULL DEFAULT 0,
     [PrintFatoraDirect] bit NULL DEFAULT 0,
@@ -5903,7 +5903,7 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [TreeID_TotalShra] bigint NULL DEFAULT 0,
     [UserName] nvarchar(250) NULL,
     [UserNo] bigint NULL DEFAULT 0,
-    [WelvezoHajezType] bigint NULL DEFAULT 0,
+    [WelvezoHajezType] nvarchar(250) NULL,
     [Yearly] nvarchar(250) NULL,
     [YearNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblSheet', N'AllowFatoraItemGroupSheet') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [AllowFatoraItemGroupSheet] bit NULL DEFAULT 0
@@ -5947,7 +5947,7 @@ IF COL_LENGTH(N'dbo.TblSheet', N'FatoraCurrID') IS NULL ALTER TABLE [dbo].[TblSh
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraEntajStoreID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraEntajStoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraMandobSarNisba') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraMandobSarNisba] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraNaqdyAjel') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraNaqdyAjel] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSheet', N'FatoraSarType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraSarType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'FatoraSarType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraSarType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraStoreID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraStoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraTreeCostID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraTreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraTreeID_Mandob') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraTreeID_Mandob] bigint NULL DEFAULT 0
@@ -5971,7 +5971,7 @@ IF COL_LENGTH(N'dbo.TblSheet', N'OpeningBank') IS NULL ALTER TABLE [dbo].[TblShe
 IF COL_LENGTH(N'dbo.TblSheet', N'OpeningCash') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OpeningCash] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'OrderWorkflow') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OrderWorkflow] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'Padding') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Padding] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSheet', N'PaperType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PaperType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'PaperType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PaperType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'Prefix') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Prefix] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'PrintAfterSave') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintAfterSave] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'PrintFatoraDirect') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintFatoraDirect] bit NULL DEFAULT 0
@@ -6020,7 +6020,7 @@ IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_TotalPay') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_TotalShra') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_TotalShra] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'UserName') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [UserName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'UserNo') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [UserNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'WelvezoHajezType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [WelvezoHajezType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'WelvezoHajezType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [WelvezoHajezType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'Yearly') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Yearly] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'YearNo') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [YearNo] bigint NULL DEFAULT 0
 
@@ -6558,7 +6558,7 @@ IF COL_LENGTH(N'dbo.TblTelegramUserPreference', N'UserNo') IS NULL ALTER TABLE [
 IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [TreeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AccountClass] nvarchar(250) NULL,
-    [AccountClassManual] nvarchar(250) NULL,
+    [AccountClassManual] bit NULL DEFAULT 0,
     [Amount] decimal(18,3) NULL DEFAULT 0,
     [CarColor] nvarchar(250) NULL,
     [CarCountry] nvarchar(250) NULL,
@@ -6619,8 +6619,8 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [TreeDetails] nvarchar(max) NULL,
     [TreeGroup] nvarchar(250) NULL,
     [TreeID_1] bigint NULL DEFAULT 0,
-    [TreeIdNumber] bigint NULL DEFAULT 0,
-    [TreeIdType] bigint NULL DEFAULT 0,
+    [TreeIdNumber] nvarchar(250) NULL,
+    [TreeIdType] nvarchar(250) NULL,
     [TreeLevel] bigint NULL DEFAULT 0,
     [TreeLocation] nvarchar(250) NULL,
     [TreeMelsavel] decimal(18,3) NULL DEFAULT 0,
@@ -6633,7 +6633,7 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [TreeType] nvarchar(250) NULL,
     [WelvezoDriverTreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblTree', N'AccountClass') IS NULL ALTER TABLE [dbo].[TblTree] ADD [AccountClass] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTree', N'AccountClassManual') IS NULL ALTER TABLE [dbo].[TblTree] ADD [AccountClassManual] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTree', N'AccountClassManual') IS NULL ALTER TABLE [dbo].[TblTree] ADD [AccountClassManual] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'Amount') IS NULL ALTER TABLE [dbo].[TblTree] ADD [Amount] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'CarColor') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarColor] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'CarCountry') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarCountry] nvarchar(250) NULL
@@ -6694,8 +6694,8 @@ IF COL_LENGTH(N'dbo.TblTree', N'TreeCurrID') IS NULL ALTER TABLE [dbo].[TblTree]
 IF COL_LENGTH(N'dbo.TblTree', N'TreeDetails') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeDetails] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeGroup') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeGroup] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeID_1') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeID_1] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTree', N'TreeIdNumber') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeIdNumber] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTree', N'TreeIdType') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeIdType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTree', N'TreeIdNumber') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeIdNumber] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTree', N'TreeIdType') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeIdType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeLevel') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeLevel] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'TreeLocation') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeLocation] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeMelsavel') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeMelsavel] decimal(18,3) NULL DEFAULT 0
