@@ -2229,7 +2229,7 @@ IF OBJECT_ID(N'dbo.TblKhedma', N'U') IS NULL CREATE TABLE [dbo].[TblKhedma] (
     [Prescription] nvarchar(250) NULL,
     [QaidID] bigint NULL DEFAULT 0,
     [RequestedDate] datetime NULL,
-    [RoomChargeEnterNo] bigint NULL DEFAULT 0,
+    [RoomChargeEnterNo] bigint NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -2275,7 +2275,7 @@ IF COL_LENGTH(N'dbo.TblKhedma', N'PayMethod') IS NULL ALTER TABLE [dbo].[TblKhed
 IF COL_LENGTH(N'dbo.TblKhedma', N'Prescription') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Prescription] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'QaidID') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [QaidID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'RequestedDate') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [RequestedDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblKhedma', N'RoomChargeEnterNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [RoomChargeEnterNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblKhedma', N'RoomChargeEnterNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [RoomChargeEnterNo] bigint NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -7805,3 +7805,11 @@ BEGIN
                             AND ISNULL(d.Del, 0) <> 1 AND ISNULL(f.Del, 0) <> 1)
     ORDER BY p.PrescriptionID DESC, v.IDNumber;
 END')
+
+--[UX_TblVelratoServiceJob_Active]
+IF NOT EXISTS (SELECT 1 FROM sys.indexes WHERE name = N'UX_TblVelratoServiceJob_Active' AND object_id = OBJECT_ID(N'dbo.TblVelratoServiceJob'))
+EXEC(N'IF NOT EXISTS (SELECT 1 FROM dbo.TblVelratoServiceJob WHERE State IN (''pending'', ''running'') AND Del = 0 GROUP BY Kind, ScopeKey HAVING COUNT(*) > 1) CREATE UNIQUE INDEX UX_TblVelratoServiceJob_Active ON dbo.TblVelratoServiceJob (Kind, ScopeKey) WHERE State IN (''pending'', ''running'') AND Del = 0')
+
+--[UX_TblKhedma_RoomChargeEnterNo]
+IF NOT EXISTS (SELECT 1 FROM sys.indexes WHERE name = N'UX_TblKhedma_RoomChargeEnterNo' AND object_id = OBJECT_ID(N'dbo.TblKhedma'))
+EXEC(N'IF NOT EXISTS (SELECT 1 FROM dbo.TblKhedma WHERE RoomChargeEnterNo IS NOT NULL GROUP BY RoomChargeEnterNo HAVING COUNT(*) > 1) CREATE UNIQUE INDEX UX_TblKhedma_RoomChargeEnterNo ON dbo.TblKhedma (RoomChargeEnterNo) WHERE RoomChargeEnterNo IS NOT NULL')

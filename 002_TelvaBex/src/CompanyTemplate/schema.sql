@@ -1297,7 +1297,7 @@ CREATE TABLE [dbo].[TblKhedma] (
     [Prescription] nvarchar(250) NULL,
     [QaidID] bigint NULL DEFAULT 0,
     [RequestedDate] datetime NULL,
-    [RoomChargeEnterNo] bigint NULL DEFAULT 0,
+    [RoomChargeEnterNo] bigint NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -4598,4 +4598,11 @@ BEGIN
                             AND ISNULL(d.Del, 0) <> 1 AND ISNULL(f.Del, 0) <> 1)
     ORDER BY p.PrescriptionID DESC, v.IDNumber;
 END
+GO
+
+-- Keys that the code's duplicate-key handling relies on: one active job per kind and scope
+-- (VelratoServiceJobRepository.Enqueue), one room-charge invoice per admission (FrmSickFatora).
+CREATE UNIQUE INDEX UX_TblVelratoServiceJob_Active ON dbo.TblVelratoServiceJob (Kind, ScopeKey) WHERE State IN ('pending', 'running') AND Del = 0
+GO
+CREATE UNIQUE INDEX UX_TblKhedma_RoomChargeEnterNo ON dbo.TblKhedma (RoomChargeEnterNo) WHERE RoomChargeEnterNo IS NOT NULL
 GO
