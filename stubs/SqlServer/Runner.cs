@@ -410,6 +410,11 @@ namespace SqlServerStandIn
             _ => v.ToString()
         };
 
+        /// <summary>Text as SQL Server reads it as a date: '20240131', '20240131 13:45', ISO and the invariant forms.</summary>
+        static DateTime Date(object v) =>
+            v is string s && DateTime.TryParseExact(s.Trim(), new[] { "yyyyMMdd", "yyyyMMdd HH:mm", "yyyyMMdd HH:mm:ss", "yyyyMMdd HH:mm:ss.fff" },
+                CultureInfo.InvariantCulture, DateTimeStyles.None, out var d) ? d : Convert.ToDateTime(v, CultureInfo.InvariantCulture);
+
         /// <summary>A value converted to a variable's declared type, as SQL Server converts on assignment.</summary>
         internal static object Coerce(string type, object v)
         {
@@ -434,8 +439,8 @@ namespace SqlServerStandIn
                         }
                     case "float": return Convert.ToDouble(v, inv);
                     case "real": return Convert.ToSingle(v, inv);
-                    case "date": return (v is DateTime dd ? dd : Convert.ToDateTime(v, inv)).Date;
-                    case "datetime": case "datetime2": case "smalldatetime": return v is DateTimeOffset o ? o.DateTime : v is DateTime d2 ? d2 : Convert.ToDateTime(v, inv);
+                    case "date": return (v is DateTime dd ? dd : Date(v)).Date;
+                    case "datetime": case "datetime2": case "smalldatetime": return v is DateTimeOffset o ? o.DateTime : v is DateTime d2 ? d2 : Date(v);
                     case "datetimeoffset": return v is DateTimeOffset ? v : new DateTimeOffset(Convert.ToDateTime(v, inv));
                     case "time": return v is TimeSpan ? v : v is DateTime t ? t.TimeOfDay : TimeSpan.Parse(Text(v), inv);
                     case "uniqueidentifier": return v is Guid ? v : Guid.Parse(Text(v));
