@@ -49,7 +49,8 @@ namespace SqlServerStandIn
             if (errors.Count > 0)
             {
                 var e = errors[0];
-                Program.Log($"syntax: line {e.Line}: {e.Message}");
+                string batch = Regex.Replace(text, @"\s+", " ");
+                Program.Log($"syntax: line {e.Line}: {e.Message}: {(batch.Length > 300 ? batch[..300] + " …" : batch)}");
                 throw new SqlError(102, e.Message, 15) { Line = e.Line };
             }
             foreach (var batch in ((TSqlScript)fragment).Batches)
