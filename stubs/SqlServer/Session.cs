@@ -315,6 +315,13 @@ namespace SqlServerStandIn
                 if (guard) Execute(c, "RELEASE SAVEPOINT standin_statement", null);
                 return r;
             }
+            catch (SqlError e) when (e.Number == 596)
+            {
+                _pg.Remove(c.Database);
+                _inTran.Remove(c);
+                c.Dispose();
+                throw;
+            }
             catch (SqlError)
             {
                 if (guard) Execute(c, "ROLLBACK TO SAVEPOINT standin_statement", null);
@@ -359,8 +366,13 @@ namespace SqlServerStandIn
                 result.Affected = rd.RecordsAffected >= 0 ? rd.RecordsAffected : result.Rows.Count;
                 return result;
             }
-            catch (PostgresException e) { throw Errors.From(e, sql); }
-            catch (InvalidOperationException e) when (c.State != System.Data.ConnectionState.Open) { throw new SqlError(10054, "A transport-level error has occurred: " + e.Message, 20); }
+            catch (PostgresException e) when (!e.SqlState.StartsWith("57P")) { throw Errors.From(e, sql); }
+            catch (Exception e) when (e is NpgsqlException || c.State != System.Data.ConnectionState.Open)
+            {
+                // The backend went away (its database dropped WITH FORCE, the server stopped): severity 21 ends the client's connection too.
+                Program.Log($"PostgreSQL connection to {c.Database} lost: {e.Message}");
+                throw new SqlError(596, "Cannot continue the execution because the session is in the kill state.", 21);
+            }
         }
 
         static object ReadValue(NpgsqlDataReader rd, int i)
