@@ -44,6 +44,8 @@ export PGPASSWORD=$password
 psql_pg() { as_postgres env PGPASSWORD="$password" "$bin/psql" -h 127.0.0.1 -p "$pgport" -U postgres -d postgres -qtAX "$@"; }
 if [ "$(psql_pg -c "SELECT 1 FROM pg_roles WHERE rolname = '$login'")" != 1 ]; then
   psql_pg -c "CREATE ROLE \"$login\" LOGIN SUPERUSER PASSWORD '$password'"
+else
+  psql_pg -c "ALTER ROLE \"$login\" LOGIN SUPERUSER PASSWORD '$password'"
 fi
 [ "$(psql_pg -c "SELECT 1 FROM pg_database WHERE datname = 'master'")" = 1 ] || psql_pg -c "CREATE DATABASE master OWNER \"$login\""
 
