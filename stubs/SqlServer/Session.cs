@@ -38,7 +38,7 @@ namespace SqlServerStandIn
         readonly Dictionary<string, NpgsqlConnection> _pg = new(StringComparer.OrdinalIgnoreCase);
         readonly HashSet<NpgsqlConnection> _inTran = new();
         public readonly int Spid = Interlocked.Increment(ref _lastSpid);
-        string _login, _password, _loginDatabase;
+        string _login, _password, _loginDatabase, _host, _application;
         /// <summary>The current database as SQL Server names it (PostgreSQL's datname).</summary>
         public string Database { get; private set; }
         public int TranCount { get; private set; }
@@ -144,6 +144,8 @@ namespace SqlServerStandIn
                 if (password) for (int i = 0; i < b.Length; i++) { int x = b[i] ^ 0xA5; b[i] = (byte)((x << 4 | x >> 4) & 0xFF); }
                 return Encoding.Unicode.GetString(b);
             }
+            _host = Field(36);
+            _application = Field(48);
             _login = Field(40);
             _password = Field(44, true);
             string database = Field(68);
@@ -220,7 +222,10 @@ namespace SqlServerStandIn
             var cs = new NpgsqlConnectionStringBuilder
             {
                 Host = _cfg.PgHost, Port = _cfg.PgPort, Database = datname, Username = _login, Password = _password,
-                Pooling = false, Timeout = 15, CommandTimeout = 0, Enlist = false, ApplicationName = "sqlserver-standin " + Spid
+                Pooling = false, Timeout = 15, CommandTimeout = 0, Enlist = false,
+                // APP_NAME() and HOST_NAME() answer what the client said at login (the program marks its connections so).
+                ApplicationName = string.IsNullOrEmpty(_application) ? "sqlserver-standin " + Spid : _application,
+                Options = "-c tsql.host_name=" + System.Text.RegularExpressions.Regex.Replace(_host ?? "", @"[\s\\]", m => "\\" + m.Value)
             };
             var c = new NpgsqlConnection(cs.ConnectionString);
             try { c.Open(); }
