@@ -189,8 +189,11 @@ namespace SqlServerStandIn
                     break;
                 case SetStatisticsStatement or SetRowCountStatement: break;
                 case SetCommandStatement sc:
-                    foreach (var lt in sc.Commands.OfType<GeneralSetCommand>().Where(g => g.CommandType == GeneralSetCommandType.LockTimeout))
-                        _s.LockTimeout = Convert.ToInt32(Eval(lt.Parameter));
+                    foreach (var g in sc.Commands.OfType<GeneralSetCommand>())
+                    {
+                        if (g.CommandType == GeneralSetCommandType.LockTimeout) _s.LockTimeout = Convert.ToInt32(Eval(g.Parameter));
+                        if (g.CommandType == GeneralSetCommandType.ContextInfo) _s.ContextInfo = Eval(g.Parameter) as byte[] ?? Array.Empty<byte>();
+                    }
                     break; // DATEFORMAT, DEADLOCK_PRIORITY … as PostgreSQL has them
                 case SetErrorLevelStatement or SetTextSizeStatement: break;
                 case ProcedureStatementBody pb when st is CreateProcedureStatement or AlterProcedureStatement or CreateOrAlterProcedureStatement: SaveProcedure(pb); break;

@@ -44,6 +44,18 @@ namespace SqlServerStandIn
         public int TranCount { get; private set; }
         public string Isolation = "READ COMMITTED";
         int _lockTimeout = -1;
+        string _contextInfo;
+
+        /// <summary>SET CONTEXT_INFO: 128 bytes (zero-padded, as SQL Server keeps them), kept in PostgreSQL as the setting
+        /// tsql.context_info (hex) of each connection, for CONTEXT_INFO() in statements and triggers.</summary>
+        public byte[] ContextInfo
+        {
+            set
+            {
+                _contextInfo = Convert.ToHexString(value.Concat(new byte[Math.Max(0, 128 - value.Length)]).Take(128).ToArray()).ToLowerInvariant();
+                foreach (var c in _pg.Values) Execute(c, "SELECT set_config('tsql.context_info', $1, false)", new object[] { _contextInfo });
+            }
+        }
 
         /// <summary>SET LOCK_TIMEOUT (ms, -1 waits for ever) as PostgreSQL's lock_timeout on each connection.</summary>
         public int LockTimeout
@@ -197,7 +209,8 @@ namespace SqlServerStandIn
                 Execute(c, "DELETE FROM tsql.session_context WHERE pid = pg_backend_pid()", null);
             }
             XactAbort = NoCount = FmtOnly = BrowseInfo = false;
-            _lockTimeout = -1; // DISCARD ALL reset lock_timeout
+            _lockTimeout = -1; // DISCARD ALL reset lock_timeout and tsql.context_info
+            _contextInfo = null;
             Isolation = "READ COMMITTED";
             Database = _loginDatabase;
         }
@@ -253,6 +266,7 @@ namespace SqlServerStandIn
             Setup(c);
             Execute(c, "DELETE FROM tsql.session_context WHERE pid = pg_backend_pid()", null); // left by an earlier backend of this pid
             if (_lockTimeout >= 0) Execute(c, $"SET lock_timeout = {_lockTimeout}", null);
+            if (_contextInfo != null) Execute(c, "SELECT set_config('tsql.context_info', $1, false)", new object[] { _contextInfo });
             _pg[datname] = c;
             return c;
         }
