@@ -8,7 +8,9 @@ namespace SqlServerStandIn
         public static SqlError From(PostgresException e, string sql)
         {
             string table = e.TableName, column = e.ColumnName, constraint = e.ConstraintName;
-            string quoted = System.Text.RegularExpressions.Regex.Match(e.MessageText, "\"([^\"]+)\"").Groups[1].Value;
+            // The object PostgreSQL names: "x" quoted, or a bare column reference (column f.sheetid does not exist).
+            var named = System.Text.RegularExpressions.Regex.Match(e.MessageText, "\"([^\"]+)\"|^column (\\S+)");
+            string quoted = named.Groups[1].Success ? named.Groups[1].Value : named.Groups[2].Value;
             var error = e.SqlState switch
             {
                 "42P01" => new SqlError(208, $"Invalid object name '{quoted}'."),
