@@ -9,7 +9,7 @@ namespace SqlServerStandIn
         {
             string table = e.TableName, column = e.ColumnName, constraint = e.ConstraintName;
             // The object PostgreSQL names: "x" quoted, or a bare column reference (column f.sheetid does not exist).
-            var named = System.Text.RegularExpressions.Regex.Match(e.MessageText, "\"([^\"]+)\"|^column (\\S+)");
+            var named = System.Text.RegularExpressions.Regex.Match(e.MessageText, "\"([^\"]+)\"|^column ([^\"\\s]+) ");
             string quoted = named.Groups[1].Success ? named.Groups[1].Value : named.Groups[2].Value;
             var error = e.SqlState switch
             {
