@@ -130,9 +130,9 @@ namespace SqlServerStandIn
 
         bool Login()
         {
-            if (_tds.Read() is not var (t, _, pre) || t != Tds.PreLogin) return false;
-            // VERSION 15.0.2000, ENCRYPTION not supported, INSTOPT, THREADID, MARS off.
-            byte[] body = { 0x0F, 0x00, 0x07, 0xD0, 0x00, 0x00, 0x02, 0x00, 0x00 };
+            if (_tds.Read() is not var (t, _, _) || t != Tds.PreLogin) return false;
+            // VERSION 16.0.1000 (as SERVERPROPERTY answers), ENCRYPTION not supported, INSTOPT, THREADID, MARS off.
+            byte[] body = { 16, 0, 0x03, 0xE8, 0x00, 0x00, 0x02, 0x00, 0x00 };
             var p = new MemoryStream();
             byte[][] opts = { new byte[] { 0, 0, 26, 0, 6 }, new byte[] { 1, 0, 32, 0, 1 }, new byte[] { 2, 0, 33, 0, 1 }, new byte[] { 3, 0, 34, 0, 0 }, new byte[] { 4, 0, 34, 0, 1 } };
             foreach (var o in opts) p.Write(o);
@@ -186,12 +186,11 @@ namespace SqlServerStandIn
             w.Message(false, 5703, 1, 0, "Changed language setting to us_english.", _cfg.ServerName, "", 1);
             w.Token(0xAD, a =>
             {
-                a.Write((byte)1); a.Write(new byte[] { 0x74, 0, 0, 4 }); a.BVarChar("Microsoft SQL Server"); a.Write(new byte[] { 15, 0, 0x07, 0xD0 });
+                a.Write((byte)1); a.Write(new byte[] { 0x74, 0, 0, 4 }); a.BVarChar("Microsoft SQL Server"); a.Write(new byte[] { 16, 0, 0x03, 0xE8 });
             });
             packetSize = Math.Clamp(packetSize, 512, 32767);
             w.EnvChange(4, packetSize.ToString(), "4096");
-            if (extension) w.Write((byte)0xAE); // FEATUREEXTACK: no feature acknowledged
-            if (extension) w.Write((byte)0xFF);
+            if (extension) w.Write(new byte[] { 0xAE, 0xFF }); // FEATUREEXTACK: no feature acknowledged
             w.Done(0xFD, Tds.DoneFinal, 0, 0);
             _tds.Write(Tds.Reply, w.ToArray());
             _tds.PacketSize = packetSize;
