@@ -62,6 +62,7 @@ namespace SqlServerStandIn
         /// <summary>Calls a system or stored procedure; returns its return status.</summary>
         int Call(string name, List<Arg> args)
         {
+            name = name.Replace("[", "").Replace("]", "").Replace("\"", ""); // an RPC names it as the client wrote it: [dbo].[Proc]
             string bare = name.Contains('.') ? name[(name.LastIndexOf('.') + 1)..] : name;
             switch (bare.ToLowerInvariant())
             {
