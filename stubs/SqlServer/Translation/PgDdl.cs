@@ -179,12 +179,28 @@ namespace SqlServerStandIn.Translation
             return "ALTER TABLE " + table + " " + string.Join(", ", items);
         }
 
-        /// <summary>Index names are per table in SQL Server and per schema in PostgreSQL: the index is called table$index.</summary>
+        /// <summary>Index names are per table in SQL Server and per schema in PostgreSQL: the index is called table$index
+        /// (shortened with a hash where that passes PostgreSQL's 63 bytes); its comment keeps the name as written.</summary>
+        static string PgIndexName(string table, string index)
+        {
+            var full = (table + "$" + index).ToLowerInvariant();
+            if (System.Text.Encoding.UTF8.GetByteCount(full) <= 63) return full;
+            var hash = Convert.ToHexString(System.Security.Cryptography.MD5.HashData(System.Text.Encoding.UTF8.GetBytes(full))).Substring(0, 8).ToLowerInvariant();
+            string Cut(string x, int bytes) { while (System.Text.Encoding.UTF8.GetByteCount(x) > bytes) x = x.Substring(0, x.Length - 1); return x; }
+            return Cut(table.ToLowerInvariant(), 20) + "$" + Cut(index.ToLowerInvariant(), 32) + "~" + hash;
+        }
+
         string IndexSql(Identifier name, string table, bool unique, IEnumerable<string> cols, string tail)
         {
             var bare = table.Substring(table.LastIndexOf('.') + 1).Trim('"');
-            var ix = name != null ? Q(bare + "$" + name.Value) : "";
-            return "CREATE " + (unique ? "UNIQUE " : "") + "INDEX " + ix + " ON " + table + " (" + string.Join(", ", cols) + ")" + (tail ?? "");
+            var ix = name != null ? Q(PgIndexName(bare, name.Value)) : "";
+            var sql = "CREATE " + (unique ? "UNIQUE " : "") + "INDEX " + ix + " ON " + table + " (" + string.Join(", ", cols) + ")" + (tail ?? "");
+            if (name != null)
+            {
+                var dot = table.LastIndexOf("\".\"", StringComparison.Ordinal);
+                sql += "; COMMENT ON INDEX " + (dot >= 0 ? table.Substring(0, dot + 1) + "." : "") + ix + " IS " + Lit(name.Value);
+            }
+            return sql;
         }
 
         string IndexName(SchemaObjectName table, string index)
@@ -192,7 +208,7 @@ namespace SqlServerStandIn.Translation
             var t = Obj(table);
             var dot = t.LastIndexOf("\".\"", StringComparison.Ordinal);
             var schema = dot >= 0 ? t.Substring(0, dot + 1) + "." : "";
-            return schema + Q(table.BaseIdentifier.Value + "$" + index);
+            return schema + Q(PgIndexName(table.BaseIdentifier.Value, index));
         }
 
         string CreateIndex(CreateIndexStatement ci)

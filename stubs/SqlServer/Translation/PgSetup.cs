@@ -49,32 +49,49 @@ BEGIN
   END LOOP;
 END $$;
 
--- Text that holds numbers compares with and computes with numbers, and is stored into number, date and bit
--- columns, as SQL Server converts it ('' reads as 0).
-CREATE OR REPLACE FUNCTION tsql.num(citext) RETURNS numeric LANGUAGE sql IMMUTABLE STRICT AS
-  $f$SELECT CASE WHEN btrim($1::text) = '' THEN 0 ELSE btrim($1::text)::numeric END$f$;
+-- Text that holds numbers, dates, flags or ids compares with them and computes with numbers, and is stored into
+-- such columns, as SQL Server converts it ('' reads as 0): for citext values and for text ones (a parameter bound
+-- as text). citext beside text compares ignoring case.
+CREATE OR REPLACE FUNCTION tsql.num(text) RETURNS numeric LANGUAGE sql IMMUTABLE STRICT AS
+  $f$SELECT CASE WHEN btrim($1) = '' THEN 0 ELSE btrim($1)::numeric END$f$;
 DO $$
-DECLARE t text; o record; f text;
+DECLARE s text; t text; o record; f text; conv text; ops text[];
 BEGIN
-  FOREACH t IN ARRAY ARRAY['integer', 'bigint', 'smallint', 'numeric'] LOOP
-    FOR o IN SELECT * FROM (VALUES ('=', 'eq'), ('<>', 'ne'), ('<', 'lt'), ('>', 'gt'), ('<=', 'le'), ('>=', 'ge'), ('+', 'add'), ('-', 'sub'), ('*', 'mul'), ('/', 'div')) AS v(op, n) LOOP
-      f := format('tsql.%s_ct_%s', o.n, replace(t, ' ', '_'));
-      EXECUTE format('CREATE OR REPLACE FUNCTION %s(citext, %s) RETURNS %s LANGUAGE sql IMMUTABLE AS %L', f, t,
-                     CASE WHEN o.n IN ('add', 'sub', 'mul', 'div') THEN 'numeric' ELSE 'boolean' END, format('SELECT tsql.num($1) %s $2', o.op));
-      IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = o.op AND oprleft = 'citext'::regtype AND oprright = t::regtype) THEN
-        EXECUTE format('CREATE OPERATOR public.%s (LEFTARG = citext, RIGHTARG = %s, FUNCTION = %s)', o.op, t, f);
-      END IF;
-      f := format('tsql.%s_tc_%s', o.n, replace(t, ' ', '_'));
-      EXECUTE format('CREATE OR REPLACE FUNCTION %s(%s, citext) RETURNS %s LANGUAGE sql IMMUTABLE AS %L', f, t,
-                     CASE WHEN o.n IN ('add', 'sub', 'mul', 'div') THEN 'numeric' ELSE 'boolean' END, format('SELECT $1 %s tsql.num($2)', o.op));
-      IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = o.op AND oprleft = t::regtype AND oprright = 'citext'::regtype) THEN
-        EXECUTE format('CREATE OPERATOR public.%s (LEFTARG = %s, RIGHTARG = citext, FUNCTION = %s)', o.op, t, f);
+  FOREACH s IN ARRAY ARRAY['citext', 'text'] LOOP
+    FOREACH t IN ARRAY ARRAY['integer', 'bigint', 'smallint', 'numeric', 'double precision', 'real', 'date', 'timestamp without time zone', 'time without time zone', 'boolean', 'uuid'] LOOP
+      conv := CASE WHEN t IN ('integer', 'bigint', 'smallint', 'numeric') THEN 'tsql.num(%s::text)'
+                   WHEN t = 'boolean' THEN 'tsql.to_bit(%s::text)'
+                   WHEN t IN ('date', 'timestamp without time zone') THEN format('CAST(tsql.to_datetime(%%s::text, 0) AS %s)', t)
+                   ELSE format('CAST(%%s AS %s)', t) END;
+      ops := CASE WHEN t IN ('integer', 'bigint', 'smallint', 'numeric', 'double precision', 'real') THEN ARRAY['=', '<>', '<', '>', '<=', '>=', '+', '-', '*', '/'] ELSE ARRAY['=', '<>', '<', '>', '<=', '>='] END;
+      FOR o IN SELECT op, CASE op WHEN '=' THEN 'eq' WHEN '<>' THEN 'ne' WHEN '<' THEN 'lt' WHEN '>' THEN 'gt' WHEN '<=' THEN 'le' WHEN '>=' THEN 'ge'
+                              WHEN '+' THEN 'add' WHEN '-' THEN 'sub' WHEN '*' THEN 'mul' ELSE 'div' END AS n FROM unnest(ops) AS op LOOP
+        f := format('tsql.%s_%s_%s', o.n, s, translate(t, ' ', '_'));
+        EXECUTE format('CREATE OR REPLACE FUNCTION %s(%s, %s) RETURNS %s LANGUAGE sql IMMUTABLE AS %L', f, s, t,
+                       CASE WHEN o.n IN ('add', 'sub', 'mul', 'div') THEN 'numeric' ELSE 'boolean' END, format('SELECT %s %s $2', format(conv, '$1'), o.op));
+        IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = o.op AND oprleft = s::regtype AND oprright = t::regtype) THEN
+          EXECUTE format('CREATE OPERATOR public.%s (LEFTARG = %s, RIGHTARG = %s, FUNCTION = %s)', o.op, s, t, f);
+        END IF;
+        f := format('tsql.%s_%s_%s', o.n, translate(t, ' ', '_'), s);
+        EXECUTE format('CREATE OR REPLACE FUNCTION %s(%s, %s) RETURNS %s LANGUAGE sql IMMUTABLE AS %L', f, t, s,
+                       CASE WHEN o.n IN ('add', 'sub', 'mul', 'div') THEN 'numeric' ELSE 'boolean' END, format('SELECT $1 %s %s', o.op, format(conv, '$2')));
+        IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = o.op AND oprleft = t::regtype AND oprright = s::regtype) THEN
+          EXECUTE format('CREATE OPERATOR public.%s (LEFTARG = %s, RIGHTARG = %s, FUNCTION = %s)', o.op, t, s, f);
+        END IF;
+      END LOOP;
+      IF NOT EXISTS (SELECT 1 FROM pg_cast WHERE castsource = s::regtype AND casttarget = t::regtype) THEN
+        EXECUTE format('CREATE CAST (%s AS %s) WITH INOUT AS ASSIGNMENT', s, t);
       END IF;
     END LOOP;
   END LOOP;
-  FOREACH t IN ARRAY ARRAY['integer', 'bigint', 'smallint', 'numeric', 'double precision', 'real', 'boolean', 'date', 'timestamp without time zone', 'time without time zone', 'uuid'] LOOP
-    IF NOT EXISTS (SELECT 1 FROM pg_cast WHERE castsource = 'citext'::regtype AND casttarget = t::regtype) THEN
-      EXECUTE format('CREATE CAST (citext AS %s) WITH INOUT AS ASSIGNMENT', t);
+  FOR o IN SELECT * FROM (VALUES ('=', 'eq'), ('<>', 'ne'), ('<', 'lt'), ('>', 'gt'), ('<=', 'le'), ('>=', 'ge')) AS v(op, n) LOOP
+    EXECUTE format('CREATE OR REPLACE FUNCTION tsql.%s_citext_text(citext, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS %L', o.n, format('SELECT $1 %s $2::citext', o.op));
+    EXECUTE format('CREATE OR REPLACE FUNCTION tsql.%s_text_citext(text, citext) RETURNS boolean LANGUAGE sql IMMUTABLE AS %L', o.n, format('SELECT $1::citext %s $2', o.op));
+    IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = o.op AND oprleft = 'citext'::regtype AND oprright = 'text'::regtype) THEN
+      EXECUTE format('CREATE OPERATOR public.%s (LEFTARG = citext, RIGHTARG = text, FUNCTION = tsql.%s_citext_text)', o.op, o.n);
+    END IF;
+    IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = o.op AND oprleft = 'text'::regtype AND oprright = 'citext'::regtype) THEN
+      EXECUTE format('CREATE OPERATOR public.%s (LEFTARG = text, RIGHTARG = citext, FUNCTION = tsql.%s_text_citext)', o.op, o.n);
     END IF;
   END LOOP;
 END $$;
@@ -91,7 +108,7 @@ CREATE OR REPLACE FUNCTION tsql.to_bit(anyelement) RETURNS boolean LANGUAGE sql 
                    CASE lower(btrim($1::text)) WHEN 'true' THEN true WHEN 'false' THEN false ELSE btrim($1::text)::numeric <> 0 END
               ELSE $1::text::numeric <> 0 END $f$;
 CREATE OR REPLACE FUNCTION tsql.to_bit(text) RETURNS boolean LANGUAGE sql IMMUTABLE AS $f$
-  SELECT CASE lower(btrim($1)) WHEN 'true' THEN true WHEN 'false' THEN false ELSE btrim($1)::numeric <> 0 END $f$;
+  SELECT CASE lower(btrim($1)) WHEN 'true' THEN true WHEN 'false' THEN false WHEN '' THEN false ELSE btrim($1)::numeric <> 0 END $f$;
 CREATE OR REPLACE FUNCTION tsql.trunc_num(numeric) RETURNS numeric LANGUAGE sql IMMUTABLE AS 'SELECT trunc($1)';
 CREATE OR REPLACE FUNCTION tsql.trunc_num(double precision) RETURNS double precision LANGUAGE sql IMMUTABLE AS 'SELECT trunc($1)';
 CREATE OR REPLACE FUNCTION tsql.trunc_num(bigint) RETURNS bigint LANGUAGE sql IMMUTABLE AS 'SELECT $1';
@@ -472,7 +489,14 @@ CREATE OR REPLACE FUNCTION tsql.session_context(text) RETURNS text LANGUAGE sql 
 CREATE OR REPLACE FUNCTION tsql.string_split(text, text) RETURNS TABLE (value citext) LANGUAGE sql IMMUTABLE AS
   'SELECT x::citext FROM unnest(string_to_array($1, $2)) AS x';
 
--- catalog views
+-- catalog views (made anew each time: a view can't change its columns in place)
+DO $$
+DECLARE v record;
+BEGIN
+  FOR v IN SELECT schemaname, viewname FROM pg_views WHERE schemaname IN ('sys', 'tsql_information_schema') LOOP
+    EXECUTE format('DROP VIEW IF EXISTS %I.%I CASCADE', v.schemaname, v.viewname);
+  END LOOP;
+END $$;
 CREATE OR REPLACE VIEW sys.databases AS
   SELECT d.datname::citext AS name,
          CASE lower(d.datname) WHEN 'master' THEN 1 WHEN 'tempdb' THEN 2 WHEN 'model' THEN 3 WHEN 'msdb' THEN 4 ELSE d.oid::int END AS database_id,
@@ -559,7 +583,8 @@ CREATE OR REPLACE VIEW sys.identity_columns AS
 CREATE OR REPLACE VIEW sys.computed_columns AS SELECT c.*, NULL::citext AS definition, false AS is_persisted FROM sys.columns c WHERE c.is_computed;
 CREATE OR REPLACE VIEW sys.indexes AS
   SELECT i.indrelid::int AS object_id,
-         (CASE WHEN strpos(x.relname, '$') > 0 THEN substr(x.relname, strpos(x.relname, '$') + 1) ELSE x.relname END)::citext AS name,
+         coalesce(obj_description(x.oid, 'pg_class'), CASE WHEN strpos(x.relname, '$') > 0 THEN substr(x.relname, strpos(x.relname, '$') + 1) ELSE x.relname END)::citext AS name,
+         x.oid AS pg_index_oid,
          (CASE WHEN i.indisprimary THEN 1 ELSE 1 + row_number() OVER (PARTITION BY i.indrelid ORDER BY i.indexrelid) END)::int AS index_id,
          (CASE WHEN i.indisprimary THEN 1 ELSE 2 END)::smallint AS type, (CASE WHEN i.indisprimary THEN 'CLUSTERED' ELSE 'NONCLUSTERED' END)::citext AS type_desc,
          i.indisunique AS is_unique, i.indisprimary AS is_primary_key,
@@ -573,8 +598,7 @@ CREATE OR REPLACE VIEW sys.index_columns AS
          (CASE WHEN k.n <= i.indnkeyatts THEN k.n ELSE 0 END)::smallint AS key_ordinal, 0::smallint AS partition_ordinal,
          (i.indoption[k.n - 1] & 1) = 1 AS is_descending_key, k.n > i.indnkeyatts AS is_included_column
     FROM sys.indexes ix
-    JOIN pg_index i ON i.indrelid = ix.object_id::oid
-     AND (CASE WHEN strpos((SELECT relname FROM pg_class WHERE oid = i.indexrelid), '$') > 0 THEN substr((SELECT relname FROM pg_class WHERE oid = i.indexrelid), strpos((SELECT relname FROM pg_class WHERE oid = i.indexrelid), '$') + 1) ELSE (SELECT relname FROM pg_class WHERE oid = i.indexrelid) END)::citext = ix.name
+    JOIN pg_index i ON i.indexrelid = ix.pg_index_oid
     CROSS JOIN LATERAL generate_series(1, i.indnatts) AS k(n);
 CREATE OR REPLACE VIEW sys.key_constraints AS
   SELECT o.*, CASE WHEN o.type = 'PK' THEN 1 ELSE 2 END AS unique_index_id, false AS is_system_named
@@ -654,7 +678,7 @@ CREATE OR REPLACE VIEW sys.dm_db_index_usage_stats AS
 CREATE OR REPLACE VIEW sys.dm_exec_sessions AS
   SELECT a.pid::smallint AS session_id, a.backend_start::timestamp(3) AS login_time, coalesce(a.client_hostname, host(a.client_addr), 'localhost')::citext AS host_name,
          a.application_name::citext AS program_name, a.usename::citext AS login_name, (CASE a.state WHEN 'active' THEN 'running' ELSE 'sleeping' END)::citext AS status,
-         (SELECT database_id FROM sys.databases WHERE name = a.datname) AS database_id, true AS is_user_process, coalesce(a.query_start, a.backend_start)::timestamp(3) AS last_request_start_time,
+         (SELECT database_id FROM sys.databases WHERE name = a.datname::citext) AS database_id, true AS is_user_process, coalesce(a.query_start, a.backend_start)::timestamp(3) AS last_request_start_time,
          coalesce(a.state_change, a.backend_start)::timestamp(3) AS last_request_end_time, 0 AS host_process_id
     FROM pg_stat_activity a WHERE a.backend_type = 'client backend';
 CREATE OR REPLACE VIEW sys.dm_exec_connections AS
