@@ -14,6 +14,10 @@ Public Class ScreenTests
                 CType(form.Controls.Find("BtnSave", True).Single(), DevExpress.XtraEditors.SimpleButton).PerformClick()
                 Assert.Equal(DialogResult.OK, form.DialogResult)
                 Assert.Equal(".\SQLEXPRESS", settings("server_name"))
+                ' A new start reads what was saved, and the settings left at their defaults keep them.
+                Dim nextStart = CType(Activator.CreateInstance(settings.GetType(), True), Configuration.ApplicationSettingsBase)
+                Assert.Equal(".\SQLEXPRESS", nextStart("server_name"))
+                Assert.Equal("TelvaBex", nextStart("ApplicationName_"))
             Finally
                 settings("server_name") = before
                 settings.Save()
