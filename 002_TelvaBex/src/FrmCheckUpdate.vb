@@ -100,19 +100,20 @@ Public Class FrmCheckUpdate
 
     Private Sub BackgroundWorker1_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
         ' The waiting window is hidden before any message or dialog, but it stays the owner of
-        ' those dialogs.
+        ' those dialogs. It is closed, not disposed, so that its ShowDialog ends and enables the
+        ' owner again; the caller disposes it.
         Me.Hide()
         If e.Cancelled Then
-            Me.Dispose()
+            Me.Close()
         ElseIf e.Error IsNot Nothing Then
             Trace.TraceWarning("Manual update check failed. ErrorType=" & e.Error.GetType().FullName)
-            Me.Dispose()
+            Me.Close()
         Else
             Dim result As UpdateCheckResult = TryCast(e.Result, UpdateCheckResult)
             If result Is Nothing OrElse Not String.IsNullOrWhiteSpace(result.ErrorMessage) Then
                 Trace.TraceWarning("Manual update check was unavailable.")
                 XtraMessageBox.Show(TryCast(If(Me.Owner, Me), IWin32Window), "تعذر إكمال فحص التحديث. تحقق من الاتصال ومن تفعيل اشتراك الشركة على المركز الجديد ثم أعد المحاولة.", "تحديث النظام", MessageBoxButtons.OK, MessageBoxIcon.Information)
-                Me.Dispose()
+                Me.Close()
                 Return
             End If
             If result.IsUpdateAvailable Then
@@ -142,7 +143,7 @@ Public Class FrmCheckUpdate
                 Trace.TraceInformation("Manual update check completed without a newer release. AvailableVersion=" & If(result.AvailableVersion Is Nothing, "UNKNOWN", result.AvailableVersion.ToString()))
             End If
 
-            Me.Dispose()
+            Me.Close()
         End If
     End Sub
 

@@ -94,4 +94,33 @@ Public Class StartJoinTests
             Assert.Equal("تغيير بيانات النشــــــــــاط", opened.First())
         End Using
     End Sub
+
+    ' The update check that cannot complete (the licence refused) tells so and gives the company screen back.
+    <Fact>
+    Public Sub UpdateCheckThatCannotCompleteGivesTheCompanyScreenBack()
+        Dim programModule = GetType(FrmChoseCombany).Assembly.GetType("TelvaBex.TelvaBexModule", True)
+        Dim product = programModule.GetField("SystemTypeName"), before = product.GetValue(Nothing)
+        Using selector As New FrmChoseCombany(), closer As New Timer With {.Interval = 100}
+            Noting(selector, AddressOf selector.Show)
+            selector.Enabled = True
+            selector.Controls.Find("SidebarTools", True).Single().Visible = True
+            product.SetValue(Nothing, programModule.GetField("VelratoName").GetValue(Nothing))
+            GetType(FrmChoseCombany).GetField("_companySelectionLicenseLoader", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(selector, New Func(Of Boolean)(Function() False))
+            Dim told As New List(Of String)
+            AddHandler closer.Tick, Sub()
+                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso TypeOf f IsNot FrmCheckUpdate).ToList()
+                                            told.Add(box.Text)
+                                            box.Close()
+                                        Next
+                                    End Sub
+            closer.Start()
+            Try
+                Press(selector, "BtnUpdate")
+            Finally
+                product.SetValue(Nothing, before)
+            End Try
+            Assert.Equal({"تحديث النظام"}, told)
+            Assert.True(selector.Enabled)
+        End Using
+    End Sub
 End Class
