@@ -112,7 +112,8 @@ Partial Public Class FrmChoseCombany
         If SystemTypeName = VelratoName Then
 
             My.Settings.ApplicationName_ = "TelvaBex"
-            ServerConnectionString = "Server=203.0.113.10;Database=dbVelratoActivation;User Id=Velrato;Password=<password>;"
+            ' The activation server's host is the ActivationServerHost setting of App.config where it is set.
+            ServerConnectionString = "Server=" & If(System.Configuration.ConfigurationManager.AppSettings("ActivationServerHost"), "203.0.113.10") & ";Database=dbVelratoActivation;User Id=Velrato;Password=<password>;"
             SystemTypeText = "نظام سِـيلا لإدارة الحسابات والمخازن والتصنيع"
             SystemTypeText2 = "نظام سيلا لإدارة الحسابات - شركة سيلا للتكنولوجيا"
             PictureEditLogo.Image = My.Resources.VelratoSideLogo
@@ -123,7 +124,7 @@ Partial Public Class FrmChoseCombany
 
             My.Settings.ApplicationName_ = "PelvatixSystem"
 
-            ServerConnectionString = "Server=activation-db.example;Database=dbPelvatixActivation;User Id=Pelvatix;Password=<password>;"
+            ServerConnectionString = "Server=" & If(System.Configuration.ConfigurationManager.AppSettings("ActivationServerHost"), "activation-db.example") & ";Database=dbPelvatixActivation;User Id=Pelvatix;Password=<password>;"
 
             SystemTypeText = "نظام القلال لإدارة الحسابات والمخازن والتصنيع"
             SystemTypeText2 = "نظام القلال لإدارة الحسابات - شركـة القلال للحلول البرمجية"

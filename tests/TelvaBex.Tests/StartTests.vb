@@ -26,4 +26,22 @@ Public Class StartTests
             Assert.Equal(0, CType(grid.DataSource, DataTable).Rows.Count)
         End Using
     End Sub
+
+    ' The licence server's host is the shipped ActivationServerHost setting, this machine, not the code's own address.
+    <Fact>
+    Public Sub ActivationConnectionNamesTheConfiguredHost()
+        Dim programModule = GetType(FrmChoseCombany).Assembly.GetType("TelvaBex.TelvaBexModule", True)
+        Dim product = programModule.GetField("SystemTypeName"), server = programModule.GetField("ServerConnectionString")
+        Dim before = {product.GetValue(Nothing), server.GetValue(Nothing)}
+        Using form As New FrmChoseCombany()
+            Try
+                product.SetValue(Nothing, programModule.GetField("VelratoName").GetValue(Nothing))
+                form.SetSystemInfo()
+                Assert.Equal("127.0.0.1", New SqlClient.SqlConnectionStringBuilder(CStr(server.GetValue(Nothing))).DataSource)
+            Finally
+                product.SetValue(Nothing, before(0))
+                server.SetValue(Nothing, before(1))
+            End Try
+        End Using
+    End Sub
 End Class
