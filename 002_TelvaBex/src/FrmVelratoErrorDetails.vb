@@ -88,8 +88,9 @@ Partial Public Class FrmVelratoErrorDetails
     End Function
 
     ''' <summary>
-    ''' BtnOptions takes the OK button's text, font and place. OK is hidden rather than removed, so
-    ''' the box still lays it out and its position can be tracked.
+    ''' BtnOptions takes the OK button's text, font and place. OK stays under BtnOptions rather than
+    ''' hidden or removed, so the box still lays it out (and keeps room for it) and its position can
+    ''' be tracked.
     ''' </summary>
     Private Sub NativeProblemShowing(sender As Object, e As DevExpress.XtraEditors.XtraMessageShowingArgs)
         _nativeDialog = e.MessageBoxForm
@@ -99,6 +100,8 @@ Partial Public Class FrmVelratoErrorDetails
         _nativeDialog.AllowFormSkin = True
         _nativeDialog.LookAndFeel.UseDefaultLookAndFeel = True
         _nativeDialog.RightToLeft = System.Windows.Forms.RightToLeft.Yes
+        ' A box with no owner (an unexpected error) opens in the middle of the screen.
+        If e.MessageBoxArgs.Owner Is Nothing Then _nativeDialog.StartPosition = FormStartPosition.CenterScreen
 
         BtnOptions.Text = _nativeOk.Text
         BtnOptions.Font = _nativeOk.Font
@@ -109,7 +112,7 @@ Partial Public Class FrmVelratoErrorDetails
         OptionsManager.ForceInitialize()
         AddHandler _nativeDialog.Layout, AddressOf NativeProblemLayout
         AlignNativeOptions()
-        _nativeOk.Visible = False
+        BtnOptions.BringToFront()
         ' Enter and Esc both press BtnOptions, so both close the box with OK.
         _nativeDialog.AcceptButton = BtnOptions
         _nativeDialog.CancelButton = BtnOptions
