@@ -41,7 +41,7 @@ IF OBJECT_ID(N'dbo.TblItemImportLedger', N'U') IS NOT NULL
     EXEC sys.sp_executesql N'SELECT COUNT(*) AS ImportedBefore FROM dbo.TblItemImportLedger WHERE ImportBatchKey=@k AND EntityType=1', N'@k nvarchar(64)', @k = @key;
 GO
 -- The ledger keeps each catalogue row the import added, so that a second run adds nothing twice and
--- brings back nothing the user deleted.
+-- brings back nothing the user deleted. A ledger that an older schema made gets the columns it lacks.
 IF OBJECT_ID(N'dbo.TblItemImportLedger', N'U') IS NULL
 CREATE TABLE dbo.TblItemImportLedger(
     IDNumber bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -52,6 +52,11 @@ CREATE TABLE dbo.TblItemImportLedger(
     SaveUser bigint NOT NULL,
     SaveDate date NOT NULL,
     SaveTime time(7) NOT NULL);
+IF COL_LENGTH(N'dbo.TblItemImportLedger', N'SourceKey') IS NULL ALTER TABLE dbo.TblItemImportLedger ADD SourceKey nvarchar(64) NULL;
+IF COL_LENGTH(N'dbo.TblItemImportLedger', N'TargetID') IS NULL ALTER TABLE dbo.TblItemImportLedger ADD TargetID bigint NULL;
+IF COL_LENGTH(N'dbo.TblItemImportLedger', N'SaveUser') IS NULL ALTER TABLE dbo.TblItemImportLedger ADD SaveUser bigint NULL;
+IF COL_LENGTH(N'dbo.TblItemImportLedger', N'SaveDate') IS NULL ALTER TABLE dbo.TblItemImportLedger ADD SaveDate date NULL;
+IF COL_LENGTH(N'dbo.TblItemImportLedger', N'SaveTime') IS NULL ALTER TABLE dbo.TblItemImportLedger ADD SaveTime time(7) NULL;
 GO
 SET NOCOUNT ON;
 SET XACT_ABORT ON;
