@@ -34,9 +34,8 @@ GO
 -- an earlier run of this catalogue already added.
 SET NOCOUNT ON;
 DECLARE @key nvarchar(64) = (SELECT BatchKey FROM #PharmacyImportConfig);
-SELECT COUNT(*) AS CatalogItems,
-       SUM(CASE WHEN EXISTS(SELECT 1 FROM dbo.TblItem i WHERE i.ItemName = c.ItemName AND ISNULL(i.Del, 0) <> 1) THEN 1 ELSE 0 END) AS ExistingNames
-FROM #PharmacyCatalog c;
+SELECT (SELECT COUNT(*) FROM #PharmacyCatalog) AS CatalogItems,
+       (SELECT COUNT(*) FROM #PharmacyCatalog c WHERE EXISTS(SELECT 1 FROM dbo.TblItem i WHERE i.ItemName = c.ItemName AND ISNULL(i.Del, 0) <> 1)) AS ExistingNames;
 IF OBJECT_ID(N'dbo.TblItemImportLedger', N'U') IS NOT NULL
     EXEC sys.sp_executesql N'SELECT COUNT(*) AS ImportedBefore FROM dbo.TblItemImportLedger WHERE ImportBatchKey=@k AND EntityType=1', N'@k nvarchar(64)', @k = @key;
 GO
