@@ -13,7 +13,7 @@ Public Class ModuleScriptTests
         Dim server = "Data Source=127.0.0.1;User ID=sa;Password=Telva.Local1;Pooling=false;"
         Using c As New SqlConnection(server & "Initial Catalog=master")
             c.Open()
-            Using cmd As New SqlCommand("IF DB_ID(@n) IS NOT NULL EXEC(N'DROP DATABASE '+QUOTENAME(@n)); EXEC(N'CREATE DATABASE '+QUOTENAME(@n));", c)
+            Using cmd As New SqlCommand("DECLARE @q nvarchar(300)=QUOTENAME(@n), @sql nvarchar(400); IF DB_ID(@n) IS NOT NULL BEGIN SET @sql=N'DROP DATABASE '+@q; EXEC(@sql); END; SET @sql=N'CREATE DATABASE '+@q; EXEC(@sql);", c)
                 cmd.Parameters.AddWithValue("@n", name)
                 cmd.ExecuteNonQuery()
             End Using
