@@ -3,10 +3,10 @@ Imports Newtonsoft.Json.Linq
 Imports TelvaBex
 
 ' The module scripts and templates that the program reads from its own assembly, run where the
-' program runs them. The database tests need the SQL Server replacement (stubs/SqlServer) and the
-' company template; until both are in the build they are skipped with that reason.
+' program runs them. The database tests make a new company through the company template on the SQL
+' Server replacement (stubs/SqlServer); until the template builds a company there they are skipped.
 Public Class ModuleScriptTests
-    Private Const NeedsServer As String = "needs the SQL Server replacement and the company template"
+    Private Const NeedsServer As String = "waits until the company template builds a company on the SQL Server replacement"
 
     ' A new company as the program makes one: an empty database, the template's schema and seeds.
     Private Shared Function NewCompany(name As String) As String
