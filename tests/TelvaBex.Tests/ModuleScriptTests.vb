@@ -3,25 +3,28 @@ Imports Newtonsoft.Json.Linq
 Imports TelvaBex
 
 ' The module scripts and templates that the program reads from its own assembly, run where the
-' program runs them. The database tests make a new company through the company template on the SQL
-' Server replacement (stubs/SqlServer); until the template builds a company there they are skipped.
+' program runs them. The database tests make a new company with the new-company wizard on the SQL
+' Server replacement (stubs/SqlServer); until the wizard finishes there (CompanyTemplateTests) they are skipped.
 Public Class ModuleScriptTests
-    Private Const NeedsServer As String = "waits until the company template builds a company on the SQL Server replacement"
+    Private Const NeedsServer As String = "waits until the new-company wizard finishes on the SQL Server replacement"
 
-    ' A new company as the program makes one: an empty database, the template's schema and seeds.
+    ' A new company as the program makes one: the new-company wizard's own Finish (system type 0) on the
+    ' replacement, as CompanyTemplateTests does.
     Private Shared Function NewCompany(name As String) As String
-        Dim server = "Data Source=127.0.0.1;User ID=sa;Password=Telva.Local1;Pooling=false;"
-        Using c As New SqlConnection(server & "Initial Catalog=master")
-            c.Open()
-            Using cmd As New SqlCommand("DECLARE @q nvarchar(300)=QUOTENAME(@n), @sql nvarchar(400); IF DB_ID(@n) IS NOT NULL BEGIN SET @sql=N'DROP DATABASE '+@q; EXEC(@sql); END; SET @sql=N'CREATE DATABASE '+@q; EXEC(@sql);", c)
-                cmd.Parameters.AddWithValue("@n", name)
-                cmd.ExecuteNonQuery()
-            End Using
+        Dim settings = CType(GetType(FrmNewCompany).Assembly.GetType("TelvaBex.My.MySettings", True).GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
+        settings("server_name") = "127.0.0.1" : settings("name_sa") = "sa" : settings("pas_sa") = "Telva.Local1" : settings("Company_db") = "A_TelvaBex"
+        settings("serverCn") = "Data Source=127.0.0.1;Initial Catalog=master;User ID=sa;Password=Telva.Local1"
+        Dim database = name & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Using wizard As New FrmNewCompany()
+            Noting(wizard, AddressOf wizard.Show)
+            wizard.Controls.Find("TXT_NAME", True).Single().Text = name
+            wizard.Controls.Find("TXT_DATABASE", True).Single().Text = database
+            CType(wizard.Controls.Find("SystemType", True).Single(), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 0
+            CType(wizard.Controls.Find("NextButton", True).Single(), Windows.Forms.Button).PerformClick()
+            Noting(wizard, Sub() CType(wizard.Controls.Find("FinishButton", True).Single(), Windows.Forms.Button).PerformClick())
+            Assert.False(wizard.Visible, wizard.Controls.Find("StatusLabel", True).Single().Text)
         End Using
-        Dim cs = server & "Initial Catalog=" & name
-        SilaCompanyTemplate.CreateSchema(cs)
-        SilaCompanyTemplate.SeedModules(cs, "admin", "1")
-        Return cs
+        Return "Data Source=127.0.0.1;User ID=sa;Password=Telva.Local1;Initial Catalog=" & database
     End Function
 
     Private Shared Function Scalar(cs As String, sql As String, Optional sheet As Long = 0) As Object
@@ -34,7 +37,7 @@ Public Class ModuleScriptTests
 
     <Fact(Skip:=NeedsServer)>
     Public Sub StoreInstallBuildsTheStoreAndItsConnectorContract()
-        Dim cs = NewCompany("dbVelratoStoreTest")
+        Dim cs = NewCompany("VelratoStoreTest")
         ' The store runs under the Velrato product, which the company chooser sets for such a company.
         GetType(VelratoStoreRepository).Assembly.GetType("TelvaBex.TelvaBexModule").GetField("SystemTypeName").SetValue(Nothing, "Velrato")
         Dim repo As New VelratoStoreRepository(cs, 0)
@@ -50,7 +53,7 @@ Public Class ModuleScriptTests
 
     <Fact(Skip:=NeedsServer)>
     Public Sub OpeningCrmInstallsItsTablesWithATeamAndTheCollectionActivity()
-        Dim cs = NewCompany("dbCrmTest")
+        Dim cs = NewCompany("CrmTest")
         Dim crm As New SilaCrmService(cs, 0)
         crm.EnsureReadyForUse()
         Assert.True(crm.Installed())
@@ -61,7 +64,7 @@ Public Class ModuleScriptTests
 
     <Fact(Skip:=NeedsServer)>
     Public Sub JournalNumbersComeFromTheSheetsNumberTable()
-        Dim cs = NewCompany("dbQaidNumberTest")
+        Dim cs = NewCompany("QaidNumberTest")
         Dim sheet = CLng(Scalar(cs, "SELECT TOP(1) SheetID FROM dbo.TblSheet WHERE ISNULL(Del,0)<>1 AND ISNULL(TblNoName,N'')<>N'' ORDER BY SheetID"))
         Dim table = CStr(Scalar(cs, "SELECT LTRIM(RTRIM(TblNoName)) FROM dbo.TblSheet WHERE SheetID=@sheet", sheet))
         Using c As New SqlConnection(cs)
@@ -87,7 +90,7 @@ Public Class ModuleScriptTests
 
     <Fact(Skip:=NeedsServer)>
     Public Sub PharmacyImportAddsTheCatalogueOnce()
-        Dim cs = NewCompany("dbPharmacyTest")
+        Dim cs = NewCompany("PharmacyTest")
         Assert.True(HospitalPharmacyImportService.Preview(cs).Success)
         Dim first = HospitalPharmacyImportService.Apply(cs, 1)
         Assert.True(first.Success, first.Message)
@@ -98,8 +101,9 @@ Public Class ModuleScriptTests
 
     <Fact(Skip:=NeedsServer)>
     Public Sub NewMedicalCompanyGetsItsBaseClinics()
-        Dim cs = NewCompany("dbHospitalTest")
-        Scalar(cs, "UPDATE dbo.TblProgSetting SET SystemType=6")
+        Dim cs = NewCompany("HospitalTest")
+        ' The wizard's SaveNewCompanySystemType stores a medical company's type so.
+        Scalar(cs, "UPDATE TblProgSetting SET SystemType=6")
         Dim result = HospitalBootstrapService.Apply(cs, False, 1)
         Assert.True(result.Success, result.Message)
         Assert.Equal(9, result.CreatedClinics)
