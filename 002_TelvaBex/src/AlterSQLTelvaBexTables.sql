@@ -68,8 +68,8 @@ IF COL_LENGTH(N'dbo.TblAccountTxnCategory', N'TreeID') IS NULL ALTER TABLE [dbo]
 
 --[TblAlamalyat]
 IF OBJECT_ID(N'dbo.TblAlamalyat', N'U') IS NULL CREATE TABLE [dbo].[TblAlamalyat] (
-    [Almadfo] nvarchar(250) NULL,
-    [Alqema] nvarchar(250) NULL,
+    [Almadfo] decimal(18,3) NULL DEFAULT 0,
+    [Alqema] decimal(18,3) NULL DEFAULT 0,
     [AmalyaNo] bigint NULL DEFAULT 0,
     [ComNo] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
@@ -91,8 +91,8 @@ IF OBJECT_ID(N'dbo.TblAlamalyat', N'U') IS NULL CREATE TABLE [dbo].[TblAlamalyat
     [ShiftID] bigint NULL DEFAULT 0,
     [SickNo] bigint NULL DEFAULT 0,
     [UserName] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblAlamalyat', N'Almadfo') IS NULL ALTER TABLE [dbo].[TblAlamalyat] ADD [Almadfo] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblAlamalyat', N'Alqema') IS NULL ALTER TABLE [dbo].[TblAlamalyat] ADD [Alqema] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblAlamalyat', N'Almadfo') IS NULL ALTER TABLE [dbo].[TblAlamalyat] ADD [Almadfo] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblAlamalyat', N'Alqema') IS NULL ALTER TABLE [dbo].[TblAlamalyat] ADD [Alqema] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblAlamalyat', N'AmalyaNo') IS NULL ALTER TABLE [dbo].[TblAlamalyat] ADD [AmalyaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblAlamalyat', N'ComNo') IS NULL ALTER TABLE [dbo].[TblAlamalyat] ADD [ComNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblAlamalyat', N'Del') IS NULL ALTER TABLE [dbo].[TblAlamalyat] ADD [Del] int NULL DEFAULT 0
@@ -172,7 +172,7 @@ IF OBJECT_ID(N'dbo.TblArchiveIndexJob', N'U') IS NULL CREATE TABLE [dbo].[TblArc
     [Error] nvarchar(250) NULL,
     [FileID] bigint NULL DEFAULT 0,
     [JobID] bigint NULL DEFAULT 0,
-    [LeaseUntil] nvarchar(250) NULL,
+    [LeaseUntil] datetime NULL,
     [NextPart] nvarchar(250) NULL,
     [OwnerToken] nvarchar(250) NULL,
     [Priority] bigint NULL DEFAULT 0,
@@ -187,7 +187,7 @@ IF COL_LENGTH(N'dbo.TblArchiveIndexJob', N'EngineVersion') IS NULL ALTER TABLE [
 IF COL_LENGTH(N'dbo.TblArchiveIndexJob', N'Error') IS NULL ALTER TABLE [dbo].[TblArchiveIndexJob] ADD [Error] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblArchiveIndexJob', N'FileID') IS NULL ALTER TABLE [dbo].[TblArchiveIndexJob] ADD [FileID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblArchiveIndexJob', N'JobID') IS NULL ALTER TABLE [dbo].[TblArchiveIndexJob] ADD [JobID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblArchiveIndexJob', N'LeaseUntil') IS NULL ALTER TABLE [dbo].[TblArchiveIndexJob] ADD [LeaseUntil] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblArchiveIndexJob', N'LeaseUntil') IS NULL ALTER TABLE [dbo].[TblArchiveIndexJob] ADD [LeaseUntil] datetime NULL
 IF COL_LENGTH(N'dbo.TblArchiveIndexJob', N'NextPart') IS NULL ALTER TABLE [dbo].[TblArchiveIndexJob] ADD [NextPart] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblArchiveIndexJob', N'OwnerToken') IS NULL ALTER TABLE [dbo].[TblArchiveIndexJob] ADD [OwnerToken] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblArchiveIndexJob', N'Priority') IS NULL ALTER TABLE [dbo].[TblArchiveIndexJob] ADD [Priority] bigint NULL DEFAULT 0
@@ -219,21 +219,21 @@ IF COL_LENGTH(N'dbo.TblArchiveSearchPart', N'SearchText') IS NULL ALTER TABLE [d
 --[TblBarcode]
 IF OBJECT_ID(N'dbo.TblBarcode', N'U') IS NULL CREATE TABLE [dbo].[TblBarcode] (
     [BarcodeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Alard] nvarchar(250) NULL,
-    [Alertefa] nvarchar(250) NULL,
+    [Alard] decimal(18,3) NULL DEFAULT 0,
+    [Alertefa] decimal(18,3) NULL DEFAULT 0,
     [Alhozma] nvarchar(250) NULL,
-    [Altol] nvarchar(250) NULL,
-    [BarcodeSale] bit NULL DEFAULT 0,
-    [BarcodeUnitID] bit NULL DEFAULT 0,
+    [Altol] decimal(18,3) NULL DEFAULT 0,
+    [BarcodeSale] decimal(18,3) NULL DEFAULT 0,
+    [BarcodeUnitID] bigint NULL DEFAULT 0,
     [ItemBarcode] nvarchar(250) NULL,
     [ItemID] bigint NULL DEFAULT 0,
     [SubPackCode] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblBarcode', N'Alard') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Alard] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblBarcode', N'Alertefa') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Alertefa] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblBarcode', N'Alard') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Alard] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblBarcode', N'Alertefa') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Alertefa] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBarcode', N'Alhozma') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Alhozma] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblBarcode', N'Altol') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Altol] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblBarcode', N'BarcodeSale') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [BarcodeSale] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblBarcode', N'BarcodeUnitID') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [BarcodeUnitID] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblBarcode', N'Altol') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Altol] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblBarcode', N'BarcodeSale') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [BarcodeSale] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblBarcode', N'BarcodeUnitID') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [BarcodeUnitID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBarcode', N'ItemBarcode') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [ItemBarcode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBarcode', N'ItemID') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBarcode', N'SubPackCode') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [SubPackCode] nvarchar(250) NULL
@@ -241,8 +241,16 @@ IF COL_LENGTH(N'dbo.TblBarcode', N'SubPackCode') IS NULL ALTER TABLE [dbo].[TblB
 --[TblBarcodeCreator]
 IF OBJECT_ID(N'dbo.TblBarcodeCreator', N'U') IS NULL CREATE TABLE [dbo].[TblBarcodeCreator] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Barcode] bit NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'Barcode') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [Barcode] bit NULL DEFAULT 0
+    [Barcode] nvarchar(250) NULL,
+    [ChHideSar] bit NULL DEFAULT 0,
+    [Text1] nvarchar(max) NULL,
+    [Text2] nvarchar(max) NULL,
+    [Titel] nvarchar(250) NULL)
+IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'Barcode') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [Barcode] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'ChHideSar') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [ChHideSar] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'Text1') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [Text1] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'Text2') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [Text2] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'Titel') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [Titel] nvarchar(250) NULL
 
 --[TblBranch]
 IF OBJECT_ID(N'dbo.TblBranch', N'U') IS NULL CREATE TABLE [dbo].[TblBranch] (
@@ -251,7 +259,7 @@ IF OBJECT_ID(N'dbo.TblBranch', N'U') IS NULL CREATE TABLE [dbo].[TblBranch] (
     [BranchDetails] nvarchar(max) NULL,
     [BranchLogoPath] nvarchar(250) NULL,
     [BranchName] nvarchar(250) NULL,
-    [BranchNo] bigint NULL DEFAULT 0,
+    [BranchNo] nvarchar(250) NULL,
     [BranchPhone] nvarchar(250) NULL,
     [DefaultKhazenaTreeID] bigint NULL DEFAULT 0,
     [DefaultStoreID] bigint NULL DEFAULT 0,
@@ -266,6 +274,7 @@ IF OBJECT_ID(N'dbo.TblBranch', N'U') IS NULL CREATE TABLE [dbo].[TblBranch] (
     [HideBranch] bit NULL DEFAULT 0,
     [InterBranchTreeID] bigint NULL DEFAULT 0,
     [IsMainBranch] bit NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0)
@@ -273,7 +282,7 @@ IF COL_LENGTH(N'dbo.TblBranch', N'BranchAddress') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblBranch', N'BranchDetails') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [BranchDetails] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblBranch', N'BranchLogoPath') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [BranchLogoPath] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBranch', N'BranchName') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [BranchName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblBranch', N'BranchNo') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [BranchNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblBranch', N'BranchNo') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [BranchNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBranch', N'BranchPhone') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [BranchPhone] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBranch', N'DefaultKhazenaTreeID') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [DefaultKhazenaTreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBranch', N'DefaultStoreID') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [DefaultStoreID] bigint NULL DEFAULT 0
@@ -288,6 +297,7 @@ IF COL_LENGTH(N'dbo.TblBranch', N'EditUser') IS NULL ALTER TABLE [dbo].[TblBranc
 IF COL_LENGTH(N'dbo.TblBranch', N'HideBranch') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [HideBranch] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBranch', N'InterBranchTreeID') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [InterBranchTreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBranch', N'IsMainBranch') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [IsMainBranch] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblBranch', N'Name') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBranch', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblBranch', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblBranch', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -400,344 +410,30 @@ IF COL_LENGTH(N'dbo.TblCompany', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblComp
 IF COL_LENGTH(N'dbo.TblCompany', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblCompany] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCompany', N'TreeID') IS NULL ALTER TABLE [dbo].[TblCompany] ADD [TreeID] bigint NULL DEFAULT 0
 
---[TblCrmAccess]
-IF OBJECT_ID(N'dbo.TblCrmAccess', N'U') IS NULL CREATE TABLE [dbo].[TblCrmAccess] (
-    [CanAmounts] bit NULL DEFAULT 0,
-    [CanArchive] bit NULL DEFAULT 0,
-    [CanAssign] bit NULL DEFAULT 0,
-    [CanExport] bit NULL DEFAULT 0,
-    [CanSend] bit NULL DEFAULT 0,
-    [Enabled] bigint NULL DEFAULT 0,
-    [RoleCode] nvarchar(250) NULL,
-    [RowVersion] rowversion NOT NULL,
-    [TeamId] bigint NULL DEFAULT 0,
-    [UserNo] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'CanAmounts') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [CanAmounts] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'CanArchive') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [CanArchive] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'CanAssign') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [CanAssign] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'CanExport') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [CanExport] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'CanSend') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [CanSend] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'Enabled') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [Enabled] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'RoleCode') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [RoleCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [RowVersion] rowversion NOT NULL
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'TeamId') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [TeamId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [UserNo] bigint NULL DEFAULT 0
-
---[TblCrmActivity]
-IF OBJECT_ID(N'dbo.TblCrmActivity', N'U') IS NULL CREATE TABLE [dbo].[TblCrmActivity] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AcknowledgedUtc] datetime NULL,
-    [ActivityTypeId] bigint NULL DEFAULT 0,
-    [Archived] nvarchar(250) NULL,
-    [AssignedBy] bigint NULL DEFAULT 0,
-    [AssignedUtc] datetime NULL,
-    [CompletedUtc] datetime NULL,
-    [DealId] bigint NULL DEFAULT 0,
-    [DueDate] datetime NULL,
-    [Name] nvarchar(250) NULL,
-    [OwnerUser] nvarchar(250) NULL,
-    [PartyId] bigint NULL DEFAULT 0,
-    [Priority] bigint NULL DEFAULT 0,
-    [RowVersion] rowversion NOT NULL,
-    [Status] nvarchar(250) NULL,
-    [UpdatedUtc] datetime2 NULL)
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'AcknowledgedUtc') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [AcknowledgedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'ActivityTypeId') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [ActivityTypeId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [Archived] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'AssignedBy') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [AssignedBy] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'AssignedUtc') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [AssignedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'CompletedUtc') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [CompletedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'DealId') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [DealId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'DueDate') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [DueDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'OwnerUser') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [OwnerUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'Priority') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [Priority] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [RowVersion] rowversion NOT NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'Status') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [Status] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'UpdatedUtc') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [UpdatedUtc] datetime2 NULL
-
---[TblCrmCase]
-IF OBJECT_ID(N'dbo.TblCrmCase', N'U') IS NULL CREATE TABLE [dbo].[TblCrmCase] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Archived] nvarchar(250) NULL,
-    [CategoryId] bigint NULL DEFAULT 0,
-    [CreatedUtc] datetime2 NULL,
-    [DueDate] datetime NULL,
-    [Name] nvarchar(250) NULL,
-    [OwnerUser] nvarchar(250) NULL,
-    [PartyId] bigint NULL DEFAULT 0,
-    [Priority] bigint NULL DEFAULT 0,
-    [ReopenCount] bigint NULL DEFAULT 0,
-    [Status] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblCrmCase', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [Archived] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmCase', N'CategoryId') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [CategoryId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmCase', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblCrmCase', N'DueDate') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [DueDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmCase', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmCase', N'OwnerUser') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [OwnerUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmCase', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmCase', N'Priority') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [Priority] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmCase', N'ReopenCount') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [ReopenCount] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmCase', N'Status') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [Status] nvarchar(250) NULL
-
---[TblCrmContact]
-IF OBJECT_ID(N'dbo.TblCrmContact', N'U') IS NULL CREATE TABLE [dbo].[TblCrmContact] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Archived] nvarchar(250) NULL,
-    [Consent] nvarchar(250) NULL,
-    [PartyContactID] bigint NULL DEFAULT 0,
-    [PartyId] bigint NULL DEFAULT 0,
-    [WhatsApp] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblCrmContact', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmContact] ADD [Archived] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmContact', N'Consent') IS NULL ALTER TABLE [dbo].[TblCrmContact] ADD [Consent] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmContact', N'PartyContactID') IS NULL ALTER TABLE [dbo].[TblCrmContact] ADD [PartyContactID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmContact', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmContact] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmContact', N'WhatsApp') IS NULL ALTER TABLE [dbo].[TblCrmContact] ADD [WhatsApp] nvarchar(250) NULL
-
---[TblCrmDeal]
-IF OBJECT_ID(N'dbo.TblCrmDeal', N'U') IS NULL CREATE TABLE [dbo].[TblCrmDeal] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Archived] nvarchar(250) NULL,
-    [ClosedUtc] datetime NULL,
-    [CreatedUtc] datetime2 NULL,
-    [CurrencyId] bigint NULL DEFAULT 0,
-    [DueDate] datetime NULL,
-    [ExpectedDate] datetime NULL,
-    [ExpectedValue] decimal(18,3) NULL DEFAULT 0,
-    [IsQualified] bit NULL DEFAULT 0,
-    [Name] nvarchar(250) NULL,
-    [OwnerUser] nvarchar(250) NULL,
-    [PartyId] bigint NULL DEFAULT 0,
-    [QualifiedUtc] datetime NULL,
-    [ResumeDate] datetime NULL,
-    [SourceId] bigint NULL DEFAULT 0,
-    [StageId] bigint NULL DEFAULT 0,
-    [Status] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [Archived] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'ClosedUtc') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [ClosedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'CurrencyId') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [CurrencyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'DueDate') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [DueDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'ExpectedDate') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [ExpectedDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'ExpectedValue') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [ExpectedValue] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'IsQualified') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [IsQualified] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'OwnerUser') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [OwnerUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'QualifiedUtc') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [QualifiedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'ResumeDate') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [ResumeDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'SourceId') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [SourceId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'StageId') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [StageId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'Status') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [Status] nvarchar(250) NULL
-
---[TblCrmDocument]
-IF OBJECT_ID(N'dbo.TblCrmDocument', N'U') IS NULL CREATE TABLE [dbo].[TblCrmDocument] (
-    [Available] nvarchar(250) NULL,
-    [Caption] nvarchar(250) NULL,
-    [DatabaseName] nvarchar(250) NULL,
-    [DocumentId] bigint NULL DEFAULT 0,
-    [DocumentType] bigint NULL DEFAULT 0,
-    [EntityId] bigint NULL DEFAULT 0,
-    [EntityKind] bigint NULL DEFAULT 0,
-    [PartyId] bigint NULL DEFAULT 0,
-    [PeriodLabel] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'Available') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [Available] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'Caption') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [Caption] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'DatabaseName') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [DatabaseName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'DocumentId') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [DocumentId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [DocumentType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'EntityId') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [EntityId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'EntityKind') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [EntityKind] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'PeriodLabel') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [PeriodLabel] nvarchar(250) NULL
-
---[TblCrmEvent]
-IF OBJECT_ID(N'dbo.TblCrmEvent', N'U') IS NULL CREATE TABLE [dbo].[TblCrmEvent] (
-    [Action] char(1) NULL,
-    [Details] nvarchar(max) NULL,
-    [EntityId] bigint NULL DEFAULT 0,
-    [EntityKind] bigint NULL DEFAULT 0,
-    [OccurredUtc] datetime NULL,
-    [PartyId] bigint NULL DEFAULT 0,
-    [UserNo] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'Action') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [Action] char(1) NULL
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'Details') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [Details] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'EntityId') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [EntityId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'EntityKind') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [EntityKind] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'OccurredUtc') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [OccurredUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [UserNo] bigint NULL DEFAULT 0
-
---[TblCrmField]
-IF OBJECT_ID(N'dbo.TblCrmField', N'U') IS NULL CREATE TABLE [dbo].[TblCrmField] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Archived] nvarchar(250) NULL,
-    [EntityKind] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmField', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmField] ADD [Archived] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmField', N'EntityKind') IS NULL ALTER TABLE [dbo].[TblCrmField] ADD [EntityKind] bigint NULL DEFAULT 0
-
---[TblCrmFieldValue]
-IF OBJECT_ID(N'dbo.TblCrmFieldValue', N'U') IS NULL CREATE TABLE [dbo].[TblCrmFieldValue] (
-    [EntityId] bigint NULL DEFAULT 0,
-    [FieldId] bigint NULL DEFAULT 0,
-    [Value] decimal(18,3) NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmFieldValue', N'EntityId') IS NULL ALTER TABLE [dbo].[TblCrmFieldValue] ADD [EntityId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmFieldValue', N'FieldId') IS NULL ALTER TABLE [dbo].[TblCrmFieldValue] ADD [FieldId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmFieldValue', N'Value') IS NULL ALTER TABLE [dbo].[TblCrmFieldValue] ADD [Value] decimal(18,3) NULL DEFAULT 0
-
---[TblCrmLookup]
-IF OBJECT_ID(N'dbo.TblCrmLookup', N'U') IS NULL CREATE TABLE [dbo].[TblCrmLookup] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Archived] nvarchar(250) NULL,
-    [ColorKey] nvarchar(250) NULL,
-    [Kind] bigint NULL DEFAULT 0,
-    [Name] nvarchar(250) NULL,
-    [RowVersion] rowversion NOT NULL,
-    [SortOrder] int NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmLookup', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [Archived] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmLookup', N'ColorKey') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [ColorKey] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmLookup', N'Kind') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [Kind] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmLookup', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmLookup', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [RowVersion] rowversion NOT NULL
-IF COL_LENGTH(N'dbo.TblCrmLookup', N'SortOrder') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [SortOrder] int NULL DEFAULT 0
-
---[TblCrmMessage]
-IF OBJECT_ID(N'dbo.TblCrmMessage', N'U') IS NULL CREATE TABLE [dbo].[TblCrmMessage] (
-    [ContactId] bigint NULL DEFAULT 0,
-    [CreatedUtc] datetime2 NULL,
-    [EntityId] bigint NULL DEFAULT 0,
-    [EntityKind] bigint NULL DEFAULT 0,
-    [PartyId] bigint NULL DEFAULT 0,
-    [Recipient] nvarchar(40) NULL,
-    [RequestId] uniqueidentifier NULL,
-    [UserNo] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'ContactId') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [ContactId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'EntityId') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [EntityId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'EntityKind') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [EntityKind] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'Recipient') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [Recipient] nvarchar(40) NULL
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'RequestId') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [RequestId] uniqueidentifier NULL
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [UserNo] bigint NULL DEFAULT 0
-
---[TblCrmParty]
-IF OBJECT_ID(N'dbo.TblCrmParty', N'U') IS NULL CREATE TABLE [dbo].[TblCrmParty] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Archived] nvarchar(250) NULL,
-    [CreatedUtc] datetime2 NULL,
-    [CreditDays] bigint NULL DEFAULT 0,
-    [DueDate] datetime NULL,
-    [Lat] nvarchar(250) NULL,
-    [Lng] nvarchar(250) NULL,
-    [LocationSource] nvarchar(250) NULL,
-    [LocationUtc] datetime NULL,
-    [Name] nvarchar(250) NULL,
-    [OwnerUser] nvarchar(250) NULL,
-    [PartyID] bigint NULL DEFAULT 0,
-    [Phone] nvarchar(250) NULL,
-    [PromisedPayDate] datetime NULL,
-    [SourceId] bigint NULL DEFAULT 0,
-    [TreeID] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmParty', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [Archived] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'CreditDays') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [CreditDays] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmParty', N'DueDate') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [DueDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'Lat') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [Lat] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'Lng') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [Lng] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'LocationSource') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [LocationSource] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'LocationUtc') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [LocationUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'OwnerUser') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [OwnerUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'PartyID') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [PartyID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmParty', N'Phone') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [Phone] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'PromisedPayDate') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [PromisedPayDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'SourceId') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [SourceId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmParty', N'TreeID') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [TreeID] bigint NULL DEFAULT 0
-
---[TblCrmPreference]
-IF OBJECT_ID(N'dbo.TblCrmPreference', N'U') IS NULL CREATE TABLE [dbo].[TblCrmPreference] (
-    [Kind] bigint NULL DEFAULT 0,
-    [Name] nvarchar(250) NULL,
-    [RowVersion] rowversion NOT NULL,
-    [UserNo] bigint NULL DEFAULT 0,
-    [Value] decimal(18,3) NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmPreference', N'Kind') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [Kind] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmPreference', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmPreference', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [RowVersion] rowversion NOT NULL
-IF COL_LENGTH(N'dbo.TblCrmPreference', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [UserNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmPreference', N'Value') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [Value] decimal(18,3) NULL DEFAULT 0
-
---[TblCrmSettings]
-IF OBJECT_ID(N'dbo.TblCrmSettings', N'U') IS NULL CREATE TABLE [dbo].[TblCrmSettings] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [DefaultCreditDays] bigint NULL DEFAULT 0,
-    [Enabled] nvarchar(250) NULL,
-    [StaleDealDays] bigint NULL DEFAULT 0,
-    [Version] nvarchar(250) NULL,
-    [VisitMatchMeters] decimal(18,3) NULL DEFAULT 0,
-    [VisitProofEnabled] bit NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmSettings', N'DefaultCreditDays') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [DefaultCreditDays] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmSettings', N'Enabled') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [Enabled] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmSettings', N'StaleDealDays') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [StaleDealDays] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmSettings', N'Version') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [Version] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmSettings', N'VisitMatchMeters') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [VisitMatchMeters] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmSettings', N'VisitProofEnabled') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [VisitProofEnabled] bit NULL DEFAULT 0
-
---[TblCrmVisit]
-IF OBJECT_ID(N'dbo.TblCrmVisit', N'U') IS NULL CREATE TABLE [dbo].[TblCrmVisit] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ActivityId] bigint NULL DEFAULT 0,
-    [CheckInAccuracy] bit NULL DEFAULT 0,
-    [CheckInDenied] bit NULL DEFAULT 0,
-    [CheckInLat] bit NULL DEFAULT 0,
-    [CheckInLng] bit NULL DEFAULT 0,
-    [CheckInUtc] bit NULL DEFAULT 0,
-    [CheckOutAccuracy] bit NULL DEFAULT 0,
-    [CheckOutLat] bit NULL DEFAULT 0,
-    [CheckOutLng] bit NULL DEFAULT 0,
-    [CheckOutUtc] bit NULL DEFAULT 0,
-    [DistanceMeters] decimal(18,3) NULL DEFAULT 0,
-    [Notes] nvarchar(max) NULL,
-    [PartyId] bigint NULL DEFAULT 0,
-    [PhotoFileID] bigint NULL DEFAULT 0,
-    [Source] nvarchar(250) NULL,
-    [UserNo] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'ActivityId') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [ActivityId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInAccuracy') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInAccuracy] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInDenied') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInDenied] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInLat') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInLat] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInLng') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInLng] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInUtc') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInUtc] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutAccuracy') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutAccuracy] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutLat') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutLat] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutLng') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutLng] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutUtc') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutUtc] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'DistanceMeters') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [DistanceMeters] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'Notes') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [Notes] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'PhotoFileID') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [PhotoFileID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'Source') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [Source] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [UserNo] bigint NULL DEFAULT 0
-
 --[TblCurrency]
 IF OBJECT_ID(N'dbo.TblCurrency', N'U') IS NULL CREATE TABLE [dbo].[TblCurrency] (
     [CurrID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [CurrCost] decimal(18,3) NULL DEFAULT 0,
+    [Currda] decimal(18,3) NULL DEFAULT 0,
     [Currency] nvarchar(250) NULL,
+    [Currma] decimal(18,3) NULL DEFAULT 0,
     [CurrMelsavel] nvarchar(250) NULL,
     [CurrName] nvarchar(250) NULL,
     [CurrNo] bigint NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
     [Sheet_EsalCurrID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblCurrency', N'CurrCost') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [CurrCost] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCurrency', N'Currda') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Currda] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCurrency', N'Currency') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Currency] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblCurrency', N'Currma') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Currma] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCurrency', N'CurrMelsavel') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [CurrMelsavel] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCurrency', N'CurrName') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [CurrName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCurrency', N'CurrNo') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [CurrNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCurrency', N'CurrSarf') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [CurrSarf] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCurrency', N'Del') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Del] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCurrency', N'Name') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCurrency', N'Sheet_EsalCurrID') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Sheet_EsalCurrID] bigint NULL DEFAULT 0
 
 --[TblCurrencyEsalCharge]
@@ -775,7 +471,7 @@ IF OBJECT_ID(N'dbo.TblCustomerGroup', N'U') IS NULL CREATE TABLE [dbo].[TblCusto
     [CustomerGroupID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [CustomerEstehqaqDay] bigint NULL DEFAULT 0,
     [CustomerGroupName] nvarchar(250) NULL,
-    [CustomerMaxMelsavel] nvarchar(250) NULL,
+    [CustomerMaxMelsavel] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
@@ -785,7 +481,7 @@ IF OBJECT_ID(N'dbo.TblCustomerGroup', N'U') IS NULL CREATE TABLE [dbo].[TblCusto
     [FatoraSarType] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblCustomerGroup', N'CustomerEstehqaqDay') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [CustomerEstehqaqDay] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCustomerGroup', N'CustomerGroupName') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [CustomerGroupName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCustomerGroup', N'CustomerMaxMelsavel') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [CustomerMaxMelsavel] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblCustomerGroup', N'CustomerMaxMelsavel') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [CustomerMaxMelsavel] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCustomerGroup', N'Del') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCustomerGroup', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblCustomerGroup', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [DeleteUser] bigint NULL DEFAULT 0
@@ -862,6 +558,7 @@ IF COL_LENGTH(N'dbo.TblDoctor', N'TreeID') IS NULL ALTER TABLE [dbo].[TblDoctor]
 --[TblDoctorEncounter]
 IF OBJECT_ID(N'dbo.TblDoctorEncounter', N'U') IS NULL CREATE TABLE [dbo].[TblDoctorEncounter] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AmendmentReason] nvarchar(max) NULL,
     [AssessmentSummary] nvarchar(250) NULL,
     [ChiefComplaint] nvarchar(250) NULL,
     [CompletedDate] date NULL,
@@ -879,8 +576,9 @@ IF OBJECT_ID(N'dbo.TblDoctorEncounter', N'U') IS NULL CREATE TABLE [dbo].[TblDoc
     [EiadaTypeNo] bigint NULL DEFAULT 0,
     [EncounterDate] datetime NULL,
     [EncounterTime] datetime NULL,
-    [EncounterType] bigint NULL DEFAULT 0,
+    [EncounterType] nvarchar(250) NULL,
     [EnterNo] bigint NULL DEFAULT 0,
+    [EpisodeID] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [FollowUpDate] datetime NULL,
     [IsCompleted] bit NULL DEFAULT 0,
@@ -895,10 +593,11 @@ IF OBJECT_ID(N'dbo.TblDoctorEncounter', N'U') IS NULL CREATE TABLE [dbo].[TblDoc
     [SickNo] bigint NULL DEFAULT 0,
     [SignedDate] datetime NULL,
     [SignedTime] datetime NULL,
-    [SignedUser] nvarchar(250) NULL,
+    [SignedUser] decimal(18,3) NULL DEFAULT 0,
     [Status] nvarchar(250) NULL,
     [SubjectiveSummary] nvarchar(250) NULL,
     [VersionNo] nvarchar(250) NULL)
+IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'AmendmentReason') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [AmendmentReason] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'AssessmentSummary') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [AssessmentSummary] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'ChiefComplaint') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [ChiefComplaint] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'CompletedDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [CompletedDate] date NULL
@@ -916,8 +615,9 @@ IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EiadaNo') IS NULL ALTER TABLE [dbo].[
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EiadaTypeNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EiadaTypeNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EncounterDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EncounterDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EncounterTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EncounterTime] datetime NULL
-IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EncounterType') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EncounterType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EncounterType') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EncounterType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EnterNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EnterNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EpisodeID') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EpisodeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'FollowUpDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [FollowUpDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'IsCompleted') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [IsCompleted] bit NULL DEFAULT 0
@@ -932,24 +632,90 @@ IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SaveUser') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SickNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [SickNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SignedDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [SignedDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SignedTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [SignedTime] datetime NULL
-IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SignedUser') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [SignedUser] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SignedUser') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [SignedUser] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'Status') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [Status] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SubjectiveSummary') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [SubjectiveSummary] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'VersionNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [VersionNo] nvarchar(250) NULL
 
+--[TblDoctorEncounterAudit]
+IF OBJECT_ID(N'dbo.TblDoctorEncounterAudit', N'U') IS NULL CREATE TABLE [dbo].[TblDoctorEncounterAudit] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ActingDocNo] bigint NULL DEFAULT 0,
+    [ActionKind] nvarchar(50) NULL,
+    [ComputerName] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DetailText] nvarchar(max) NULL,
+    [EncounterID] bigint NULL DEFAULT 0,
+    [EventDate] date NULL,
+    [EventText] nvarchar(max) NULL,
+    [EventTime] time(7) NULL,
+    [EventType] nvarchar(100) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [Section] nvarchar(200) NULL,
+    [SickNo] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'ActingDocNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [ActingDocNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'ActionKind') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [ActionKind] nvarchar(50) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'ComputerName') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [ComputerName] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'Del') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [Del] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'DetailText') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [DetailText] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'EncounterID') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [EncounterID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'EventDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [EventDate] date NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'EventText') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [EventText] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'EventTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [EventTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'EventType') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [EventType] nvarchar(100) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [SaveDate] date NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [SaveUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'Section') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [Section] nvarchar(200) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'SickNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [SickNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'UserNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [UserNo] bigint NULL DEFAULT 0
+
 --[TblDoctorEncounterDiagnosis]
 IF OBJECT_ID(N'dbo.TblDoctorEncounterDiagnosis', N'U') IS NULL CREATE TABLE [dbo].[TblDoctorEncounterDiagnosis] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AddToProblemList] nvarchar(250) NULL,
+    [BodySite] nvarchar(250) NULL,
+    [ClinicalStatus] nvarchar(250) NULL,
+    [CodeDisplay] nvarchar(250) NULL,
+    [CodeSystem] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
+    [DiagnosisCode] nvarchar(250) NULL,
     [DiagnosisText] nvarchar(max) NULL,
+    [DiagnosisType] bigint NULL DEFAULT 0,
     [EncounterID] bigint NULL DEFAULT 0,
     [IsPrimary] bit NULL DEFAULT 0,
-    [SequenceNo] bigint NULL DEFAULT 0)
+    [Laterality] nvarchar(250) NULL,
+    [Notes] nvarchar(max) NULL,
+    [OnsetDate] datetime NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SequenceNo] bigint NULL DEFAULT 0,
+    [Severity] varchar(20) NULL,
+    [VerificationStatus] nvarchar(250) NULL)
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'AddToProblemList') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [AddToProblemList] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'BodySite') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [BodySite] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'ClinicalStatus') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [ClinicalStatus] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'CodeDisplay') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [CodeDisplay] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'CodeSystem') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [CodeSystem] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'Del') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [Del] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'DiagnosisCode') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [DiagnosisCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'DiagnosisText') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [DiagnosisText] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'DiagnosisType') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [DiagnosisType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'EncounterID') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [EncounterID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'IsPrimary') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [IsPrimary] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'Laterality') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [Laterality] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'Notes') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [Notes] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'OnsetDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [OnsetDate] datetime NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [SaveDate] date NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'SequenceNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [SequenceNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'Severity') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [Severity] varchar(20) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'VerificationStatus') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [VerificationStatus] nvarchar(250) NULL
 
 --[TblDoctorEncounterFieldValue]
 IF OBJECT_ID(N'dbo.TblDoctorEncounterFieldValue', N'U') IS NULL CREATE TABLE [dbo].[TblDoctorEncounterFieldValue] (
@@ -996,45 +762,10 @@ IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'ValueType') IS NULL ALTER T
 --[TblDocType]
 IF OBJECT_ID(N'dbo.TblDocType', N'U') IS NULL CREATE TABLE [dbo].[TblDocType] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [DocType] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblDocType', N'DocType') IS NULL ALTER TABLE [dbo].[TblDocType] ADD [DocType] bigint NULL DEFAULT 0
-
---[TblDocumentClassificationSession]
-IF OBJECT_ID(N'dbo.TblDocumentClassificationSession', N'U') IS NULL CREATE TABLE [dbo].[TblDocumentClassificationSession] (
     [Del] int NULL DEFAULT 0,
-    [ExpiresUtc] datetime2 NULL,
-    [MaxLevel] bigint NULL DEFAULT 0,
-    [PermissionGeneration] nvarchar(250) NULL,
-    [SaveDate] date NULL,
-    [SaveTime] time(7) NULL,
-    [SaveUser] bigint NULL DEFAULT 0,
-    [SessionID] bigint NULL DEFAULT 0,
-    [UserNo] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'Del') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [Del] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'ExpiresUtc') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [ExpiresUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'MaxLevel') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [MaxLevel] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'PermissionGeneration') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [PermissionGeneration] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [SaveDate] date NULL
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [SaveTime] time(7) NULL
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [SaveUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'SessionID') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [SessionID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'UserNo') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [UserNo] bigint NULL DEFAULT 0
-
---[TblDocumentClassificationShareOrigin]
-IF OBJECT_ID(N'dbo.TblDocumentClassificationShareOrigin', N'U') IS NULL CREATE TABLE [dbo].[TblDocumentClassificationShareOrigin] (
-    [Id] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [CloudArmedUtc] datetime NULL,
-    [OriginID] bigint NULL DEFAULT 0,
-    [Secret] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblDocumentClassificationShareOrigin', N'CloudArmedUtc') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationShareOrigin] ADD [CloudArmedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblDocumentClassificationShareOrigin', N'OriginID') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationShareOrigin] ADD [OriginID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblDocumentClassificationShareOrigin', N'Secret') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationShareOrigin] ADD [Secret] nvarchar(250) NULL
-
---[TblDocumentClassificationSnapshotState]
-IF OBJECT_ID(N'dbo.TblDocumentClassificationSnapshotState', N'U') IS NULL CREATE TABLE [dbo].[TblDocumentClassificationSnapshotState] (
-    [Id] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Generation] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSnapshotState', N'Generation') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSnapshotState] ADD [Generation] nvarchar(250) NULL
+    [DocType] bigint NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblDocType', N'Del') IS NULL ALTER TABLE [dbo].[TblDocType] ADD [Del] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDocType', N'DocType') IS NULL ALTER TABLE [dbo].[TblDocType] ADD [DocType] bigint NULL DEFAULT 0
 
 --[TblDocumentLink]
 IF OBJECT_ID(N'dbo.TblDocumentLink', N'U') IS NULL CREATE TABLE [dbo].[TblDocumentLink] (
@@ -1149,10 +880,10 @@ IF OBJECT_ID(N'dbo.TblEsal', N'U') IS NULL CREATE TABLE [dbo].[TblEsal] (
     [BranchID] bigint NULL DEFAULT 0,
     [CurrCost_da] decimal(18,3) NULL DEFAULT 0,
     [CurrCost_ma] decimal(18,3) NULL DEFAULT 0,
-    [CurrEsalAlkhasm] nvarchar(250) NULL,
-    [CurrEsalAlQema] nvarchar(250) NULL,
-    [CurrEsalAlQema_da] nvarchar(250) NULL,
-    [CurrEsalAlQema_ma] nvarchar(250) NULL,
+    [CurrEsalAlkhasm] decimal(18,3) NULL DEFAULT 0,
+    [CurrEsalAlQema] decimal(18,3) NULL DEFAULT 0,
+    [CurrEsalAlQema_da] decimal(18,3) NULL DEFAULT 0,
+    [CurrEsalAlQema_ma] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
     [CurrID_da] bigint NULL DEFAULT 0,
     [CurrID_ma] bigint NULL DEFAULT 0,
@@ -1171,15 +902,16 @@ IF OBJECT_ID(N'dbo.TblEsal', N'U') IS NULL CREATE TABLE [dbo].[TblEsal] (
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
-    [EsalAlkhasm] nvarchar(250) NULL,
-    [EsalAlQema] nvarchar(250) NULL,
-    [EsalAlQema_da] nvarchar(250) NULL,
-    [EsalAlQema_ma] nvarchar(250) NULL,
+    [EsalAlkhasm] decimal(18,3) NULL DEFAULT 0,
+    [EsalAlQema] decimal(18,3) NULL DEFAULT 0,
+    [EsalAlQema_da] decimal(18,3) NULL DEFAULT 0,
+    [EsalAlQema_ma] decimal(18,3) NULL DEFAULT 0,
     [EsalID] bigint NULL DEFAULT 0,
     [EsalNote] nvarchar(max) NULL,
-    [EsalPrinted] nvarchar(250) NULL,
+    [EsalPrinted] int NULL DEFAULT 0,
     [EsalSarfTypeWelvezoDriver] decimal(18,3) NULL DEFAULT 0,
     [EsalSarfWelvezoDriver] decimal(18,3) NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
     [FatoraID] bigint NULL DEFAULT 0,
     [FatoraMasrofID] bigint NULL DEFAULT 0,
     [FatoraType] bigint NULL DEFAULT 0,
@@ -1214,10 +946,10 @@ IF OBJECT_ID(N'dbo.TblEsal', N'U') IS NULL CREATE TABLE [dbo].[TblEsal] (
 IF COL_LENGTH(N'dbo.TblEsal', N'BranchID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrCost_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrCost_da] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrCost_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrCost_ma] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlkhasm') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlkhasm] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema_da] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema_ma] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlkhasm') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlkhasm] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema_da] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema_ma] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrID_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrID_da] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrID_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrID_ma] bigint NULL DEFAULT 0
@@ -1236,15 +968,16 @@ IF COL_LENGTH(N'dbo.TblEsal', N'DocumentWait') IS NULL ALTER TABLE [dbo].[TblEsa
 IF COL_LENGTH(N'dbo.TblEsal', N'EditDate') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblEsal', N'EditTime') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblEsal', N'EditUser') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EditUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlkhasm') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlkhasm] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema_da] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema_ma] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlkhasm') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlkhasm] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema_da] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema_ma] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalNote') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalNote] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblEsal', N'EsalPrinted') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalPrinted] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblEsal', N'EsalPrinted') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalPrinted] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalSarfTypeWelvezoDriver') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalSarfTypeWelvezoDriver] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalSarfWelvezoDriver') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalSarfWelvezoDriver] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEsal', N'Family') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [Family] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblEsal', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'FatoraMasrofID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [FatoraMasrofID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'FatoraType') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [FatoraType] bigint NULL DEFAULT 0
@@ -1292,7 +1025,7 @@ IF COL_LENGTH(N'dbo.TblEsalAndFatora', N'FatoraID') IS NULL ALTER TABLE [dbo].[T
 --[TblEwa]
 IF OBJECT_ID(N'dbo.TblEwa', N'U') IS NULL CREATE TABLE [dbo].[TblEwa] (
     [AlqesmName] nvarchar(250) NULL,
-    [BedNo] bigint NULL DEFAULT 0,
+    [BedNo] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
@@ -1307,20 +1040,20 @@ IF OBJECT_ID(N'dbo.TblEwa', N'U') IS NULL CREATE TABLE [dbo].[TblEwa] (
     [EnterTime] datetime NULL,
     [ExitDate] datetime NULL,
     [ExitTime] datetime NULL,
-    [FileExit] nvarchar(250) NULL,
+    [FileExit] decimal(18,3) NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [RoomChargeUnit] nvarchar(250) NULL,
-    [RoomInvoiceDays] bigint NULL DEFAULT 0,
+    [RoomInvoiceDays] int NULL DEFAULT 0,
     [RoomInvoiceDocumentType] bigint NULL DEFAULT 0,
     [RoomInvoiceID] bigint NULL DEFAULT 0,
-    [RoomNo] bigint NULL DEFAULT 0,
+    [RoomNo] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [SickNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblEwa', N'AlqesmName') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [AlqesmName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblEwa', N'BedNo') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [BedNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEwa', N'BedNo') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [BedNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblEwa', N'Del') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEwa', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblEwa', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [DeleteUser] bigint NULL DEFAULT 0
@@ -1335,14 +1068,14 @@ IF COL_LENGTH(N'dbo.TblEwa', N'EnterNo') IS NULL ALTER TABLE [dbo].[TblEwa] ADD 
 IF COL_LENGTH(N'dbo.TblEwa', N'EnterTime') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [EnterTime] datetime NULL
 IF COL_LENGTH(N'dbo.TblEwa', N'ExitDate') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [ExitDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblEwa', N'ExitTime') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [ExitTime] datetime NULL
-IF COL_LENGTH(N'dbo.TblEwa', N'FileExit') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [FileExit] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblEwa', N'FileExit') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [FileExit] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEwa', N'ItemID') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEwa', N'Note') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblEwa', N'RoomChargeUnit') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomChargeUnit] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblEwa', N'RoomInvoiceDays') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomInvoiceDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEwa', N'RoomInvoiceDays') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomInvoiceDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEwa', N'RoomInvoiceDocumentType') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomInvoiceDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEwa', N'RoomInvoiceID') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomInvoiceID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblEwa', N'RoomNo') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEwa', N'RoomNo') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblEwa', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblEwa', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblEwa', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -1353,14 +1086,14 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [BillState] bigint NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
-    [CheckInDate] bit NULL DEFAULT 0,
-    [CheckOutDate] bit NULL DEFAULT 0,
+    [CheckInDate] datetime NULL,
+    [CheckOutDate] datetime NULL,
     [CompanyID] bigint NULL DEFAULT 0,
-    [CurrFatoraAlbaqy] nvarchar(250) NULL,
-    [CurrFatoraAlkhasm] nvarchar(250) NULL,
-    [CurrFatoraAlmadfo] nvarchar(250) NULL,
-    [CurrFatoraAlmadfoCard] nvarchar(250) NULL,
-    [CurrFatoraAlsafy] nvarchar(250) NULL,
+    [CurrFatoraAlbaqy] decimal(18,3) NULL DEFAULT 0,
+    [CurrFatoraAlkhasm] decimal(18,3) NULL DEFAULT 0,
+    [CurrFatoraAlmadfo] decimal(18,3) NULL DEFAULT 0,
+    [CurrFatoraAlmadfoCard] decimal(18,3) NULL DEFAULT 0,
+    [CurrFatoraAlsafy] decimal(18,3) NULL DEFAULT 0,
     [CurrFatoraTotal] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
@@ -1370,8 +1103,8 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [DeleteUser] bigint NULL DEFAULT 0,
     [DocumentClassification] tinyint NULL DEFAULT 0,
     [DocumentDate] datetime NULL,
-    [DocumentDateSadad] nvarchar(250) NULL,
-    [DocumentDateTaslem] nvarchar(250) NULL,
+    [DocumentDateSadad] datetime NULL,
+    [DocumentDateTaslem] datetime NULL,
     [DocumentID] bigint NULL DEFAULT 0,
     [DocumentNo] nvarchar(200) NULL,
     [DocumentType] bigint NULL DEFAULT 0,
@@ -1384,15 +1117,16 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [EstelamType] bigint NULL DEFAULT 0,
     [ExpectedDate] datetime NULL,
     [ExpenseAllocationMode] bigint NULL DEFAULT 0,
-    [FatoraAlbaqy] nvarchar(250) NULL,
-    [FatoraAlkhasm] nvarchar(250) NULL,
-    [FatoraAlmadfo] nvarchar(250) NULL,
-    [FatoraAlmadfoCard] nvarchar(250) NULL,
-    [FatoraAlsafy] nvarchar(250) NULL,
-    [FatoraBusy] nvarchar(250) NULL,
+    [Family] nvarchar(250) NULL,
+    [FatoraAlbaqy] decimal(18,3) NULL DEFAULT 0,
+    [FatoraAlkhasm] decimal(18,3) NULL DEFAULT 0,
+    [FatoraAlmadfo] decimal(18,3) NULL DEFAULT 0,
+    [FatoraAlmadfoCard] decimal(18,3) NULL DEFAULT 0,
+    [FatoraAlsafy] decimal(18,3) NULL DEFAULT 0,
+    [FatoraBusy] decimal(18,3) NULL DEFAULT 0,
     [FatoraBusyHost] nvarchar(250) NULL,
-    [FatoraBusyUntil] nvarchar(250) NULL,
-    [FatoraBusyUser] nvarchar(250) NULL,
+    [FatoraBusyUntil] datetime NULL,
+    [FatoraBusyUser] bigint NULL DEFAULT 0,
     [FatoraDetailsNote] nvarchar(max) NULL,
     [FatoraDocumentType] bigint NULL DEFAULT 0,
     [FatoraGarmetraDocumentType] bigint NULL DEFAULT 0,
@@ -1401,7 +1135,7 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [FatoraID] bigint NULL DEFAULT 0,
     [FatoraNote] nvarchar(max) NULL,
     [FatoraPayShraID] bigint NULL DEFAULT 0,
-    [FatoraPrinted] nvarchar(250) NULL,
+    [FatoraPrinted] int NULL DEFAULT 0,
     [FatoraTotal] decimal(18,3) NULL DEFAULT 0,
     [FatoraType] bigint NULL DEFAULT 0,
     [FinancialTxnID] bigint NULL DEFAULT 0,
@@ -1414,7 +1148,8 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [HajezID] bigint NULL DEFAULT 0,
     [HasMarbleDetails] bit NULL DEFAULT 0,
     [KeyId] bigint NULL DEFAULT 0,
-    [ManufacturingBatchVersion] nvarchar(250) NULL,
+    [ManufacturingBatchVersion] decimal(18,3) NULL DEFAULT 0,
+    [Net] decimal(18,3) NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [OfflineRef] nvarchar(250) NULL,
     [OrderClosedBy] nvarchar(250) NULL,
@@ -1426,16 +1161,18 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [RealCheckOutDate] datetime NULL,
     [RolloverID] bigint NULL DEFAULT 0,
     [RoomID] bigint NULL DEFAULT 0,
-    [RoomStatus] nvarchar(250) NULL,
+    [RoomStatus] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [Sheet] nvarchar(250) NULL,
+    [SheetID] bigint NULL DEFAULT 0,
     [ShiftID] bigint NULL DEFAULT 0,
     [ShippingComID] bigint NULL DEFAULT 0,
     [SourcePrescriptionID] bigint NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0,
     [ToStoreID] bigint NULL DEFAULT 0,
+    [Total] decimal(18,3) NULL DEFAULT 0,
     [ToTreeCostID] bigint NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0,
@@ -1443,17 +1180,18 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [TreeID_Card] bigint NULL DEFAULT 0,
     [TreeID_Khazena] bigint NULL DEFAULT 0,
     [TreeID_Mandob] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0,
     [VarianceAwaiting] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblFatora', N'BillState') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [BillState] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'BranchID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [BranchID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'CheckInDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CheckInDate] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'CheckOutDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CheckOutDate] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'CheckInDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CheckInDate] datetime NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'CheckOutDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CheckOutDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'CompanyID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CompanyID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlbaqy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlbaqy] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlkhasm') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlkhasm] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlmadfo') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlmadfo] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlmadfoCard') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlmadfoCard] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlsafy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlsafy] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlbaqy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlbaqy] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlkhasm') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlkhasm] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlmadfo') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlmadfo] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlmadfoCard') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlmadfoCard] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlsafy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlsafy] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraTotal') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraTotal] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'CurrID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'CurrSarf') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrSarf] decimal(18,3) NULL DEFAULT 0
@@ -1463,8 +1201,8 @@ IF COL_LENGTH(N'dbo.TblFatora', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblFat
 IF COL_LENGTH(N'dbo.TblFatora', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DeleteUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentClassification] tinyint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'DocumentDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'DocumentDateSadad') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentDateSadad] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'DocumentDateTaslem') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentDateTaslem] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'DocumentDateSadad') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentDateSadad] datetime NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'DocumentDateTaslem') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentDateTaslem] datetime NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'DocumentID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'DocumentNo') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentNo] nvarchar(200) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentType] bigint NULL DEFAULT 0
@@ -1477,15 +1215,16 @@ IF COL_LENGTH(N'dbo.TblFatora', N'EstehqaqDate') IS NULL ALTER TABLE [dbo].[TblF
 IF COL_LENGTH(N'dbo.TblFatora', N'EstelamType') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [EstelamType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ExpectedDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ExpectedDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'ExpenseAllocationMode') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ExpenseAllocationMode] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlbaqy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlbaqy] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlkhasm') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlkhasm] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlmadfo') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlmadfo] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlmadfoCard') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlmadfoCard] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlsafy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlsafy] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusy] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'Family') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Family] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlbaqy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlbaqy] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlkhasm') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlkhasm] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlmadfo') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlmadfo] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlmadfoCard') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlmadfoCard] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlsafy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlsafy] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusy] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusyHost') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusyHost] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusyUntil') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusyUntil] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusyUser') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusyUser] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusyUntil') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusyUntil] datetime NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusyUser') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusyUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraDetailsNote') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraDetailsNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraDocumentType') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraGarmetraDocumentType') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraGarmetraDocumentType] bigint NULL DEFAULT 0
@@ -1494,7 +1233,7 @@ IF COL_LENGTH(N'dbo.TblFatora', N'FatoraGridNote') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraNote') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraPayShraID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraPayShraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraPrinted') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraPrinted] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraPrinted') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraPrinted] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraTotal') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraTotal] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraType') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FinancialTxnID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FinancialTxnID] bigint NULL DEFAULT 0
@@ -1507,7 +1246,8 @@ IF COL_LENGTH(N'dbo.TblFatora', N'HajezDocumentType') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblFatora', N'HajezID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [HajezID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'HasMarbleDetails') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [HasMarbleDetails] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'KeyId') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [KeyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'ManufacturingBatchVersion') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ManufacturingBatchVersion] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'ManufacturingBatchVersion') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ManufacturingBatchVersion] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'Net') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Net] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'Note') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'OfflineRef') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [OfflineRef] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'OrderClosedBy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [OrderClosedBy] nvarchar(250) NULL
@@ -1519,16 +1259,18 @@ IF COL_LENGTH(N'dbo.TblFatora', N'QaidID') IS NULL ALTER TABLE [dbo].[TblFatora]
 IF COL_LENGTH(N'dbo.TblFatora', N'RealCheckOutDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [RealCheckOutDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'RolloverID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [RolloverID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'RoomID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [RoomID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'RoomStatus') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [RoomStatus] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'RoomStatus') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [RoomStatus] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [SaveTime] time NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'Sheet') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Sheet] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'SheetID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [SheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ShiftID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ShiftID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ShippingComID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ShippingComID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'SourcePrescriptionID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [SourcePrescriptionID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'StoreID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [StoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ToStoreID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ToStoreID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'Total') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Total] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ToTreeCostID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ToTreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'TreeCostID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [TreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'TreeID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [TreeID] bigint NULL DEFAULT 0
@@ -1536,6 +1278,7 @@ IF COL_LENGTH(N'dbo.TblFatora', N'TreeID_2') IS NULL ALTER TABLE [dbo].[TblFator
 IF COL_LENGTH(N'dbo.TblFatora', N'TreeID_Card') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [TreeID_Card] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'TreeID_Khazena') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [TreeID_Khazena] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'TreeID_Mandob') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [TreeID_Mandob] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'UserNo') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [UserNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'VarianceAwaiting') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [VarianceAwaiting] nvarchar(250) NULL
 
 --[TblFatoraCostSource]
@@ -1594,13 +1337,14 @@ IF COL_LENGTH(N'dbo.TblFatoraExpense', N'TreeID') IS NULL ALTER TABLE [dbo].[Tbl
 --[TblFatoraHaraka]
 IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatoraHaraka] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Aladad] nvarchar(250) NULL,
-    [Alard] nvarchar(250) NULL,
-    [Alertefa] nvarchar(250) NULL,
+    [Aladad] decimal(18,3) NULL DEFAULT 0,
+    [Alard] decimal(18,3) NULL DEFAULT 0,
+    [Alertefa] decimal(18,3) NULL DEFAULT 0,
     [Alhozma] nvarchar(250) NULL,
-    [Almadfo] nvarchar(250) NULL,
-    [AltahmelQema] nvarchar(250) NULL,
-    [Altol] nvarchar(250) NULL,
+    [Almadfo] decimal(18,3) NULL DEFAULT 0,
+    [AltahmelQema] decimal(18,3) NULL DEFAULT 0,
+    [Altol] decimal(18,3) NULL DEFAULT 0,
+    [BarcodeID] bigint NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CarIDNo] nvarchar(250) NULL,
     [CostAllocationPercent] decimal(18,3) NULL DEFAULT 0,
@@ -1609,13 +1353,16 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [CurrSar] decimal(18,3) NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
     [CysarexBarcode] nvarchar(250) NULL,
-    [CysarexBarcodeID] nvarchar(250) NULL,
+    [CysarexBarcodeID] bigint NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
+    [DocumentWait] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
     [EiadaNo] bigint NULL DEFAULT 0,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
     [ExpectedDate] datetime NULL,
-    [ExpenseAllocated] nvarchar(250) NULL,
+    [ExpenseAllocated] decimal(18,3) NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [FatoraKmia] decimal(18,3) NULL DEFAULT 0,
     [GarmetraAmalID] bigint NULL DEFAULT 0,
@@ -1632,31 +1379,33 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [ItemName] nvarchar(max) NULL,
     [JardCalcVersion] bigint NULL DEFAULT 0,
     [KhedmaDate] datetime NULL,
-    [Kmia] nvarchar(250) NULL,
+    [Kmia] decimal(18,3) NULL DEFAULT 0,
     [KmiaJard] decimal(18,3) NULL DEFAULT 0,
-    [KmiaPay] bigint NULL DEFAULT 0,
-    [KmiaShra] nvarchar(250) NULL,
+    [KmiaPay] decimal(18,3) NULL DEFAULT 0,
+    [KmiaShra] decimal(18,3) NULL DEFAULT 0,
     [LabMahlolNo] bigint NULL DEFAULT 0,
     [LabResult] nvarchar(250) NULL,
     [LineIndex] bigint NULL DEFAULT 0,
     [ManualExpenseAllocation] nvarchar(250) NULL,
     [MarbleGroupID] bigint NULL DEFAULT 0,
     [MarbleUnitName] nvarchar(250) NULL,
-    [MaxUnitKmia] nvarchar(250) NULL,
+    [MaxUnitKmia] decimal(18,3) NULL DEFAULT 0,
     [MedicalServiceID] uniqueidentifier NULL,
-    [MontajItemNisba] decimal(18,3) NULL DEFAULT 0,
+    [MontajItemNisba] nvarchar(250) NULL,
     [Note] nvarchar(max) NULL,
-    [Printed] nvarchar(250) NULL,
+    [Printed] int NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
     [ProjectItemID] bigint NULL DEFAULT 0,
+    [QaidID] bigint NULL DEFAULT 0,
     [RecNote] nvarchar(max) NULL,
     [Sar] decimal(18,3) NULL DEFAULT 0,
+    [SaveUser] bigint NULL DEFAULT 0,
     [SilaLineOrder] bigint NULL DEFAULT 0,
     [SlahiaDate] date NULL,
     [StoreID] bigint NULL DEFAULT 0,
     [StoreName] nvarchar(max) NULL,
     [Sum] decimal(18,3) NULL DEFAULT 0,
-    [SumAlmadfo] nvarchar(250) NULL,
+    [SumAlmadfo] decimal(18,3) NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
     [UnitID] bigint NULL DEFAULT 0,
     [UnitKmia] decimal(18,3) NULL DEFAULT 0,
@@ -1664,13 +1413,14 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [WasteOfIDNumber] bigint NULL DEFAULT 0,
     [WastePercent] decimal(18,3) NULL DEFAULT 0,
     [WorkspaceMovement] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Aladad') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Aladad] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Alard') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Alard] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Alertefa') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Alertefa] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Aladad') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Aladad] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Alard') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Alard] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Alertefa') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Alertefa] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Alhozma') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Alhozma] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Almadfo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Almadfo] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'AltahmelQema') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [AltahmelQema] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Altol') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Altol] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Almadfo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Almadfo] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'AltahmelQema') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [AltahmelQema] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Altol') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Altol] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'BarcodeID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [BarcodeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'BranchID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CarIDNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CarIDNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CostAllocationPercent') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CostAllocationPercent] decimal(18,3) NULL DEFAULT 0
@@ -1679,13 +1429,16 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CurrID') IS NULL ALTER TABLE [dbo].[TblF
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CurrSar') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CurrSar] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CurrSarf') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CurrSarf] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CysarexBarcode') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CysarexBarcode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CysarexBarcodeID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CysarexBarcodeID] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CysarexBarcodeID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CysarexBarcodeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'DocNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [DocNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [DocumentType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'DocumentWait') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [DocumentWait] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'EditDate') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [EditDate] date NULL
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'EditTime') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [EiadaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'EiadaTypeNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [EiadaTypeNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ExpectedDate') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ExpectedDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ExpenseAllocated') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ExpenseAllocated] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ExpenseAllocated') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ExpenseAllocated] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'FatoraKmia') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [FatoraKmia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'GarmetraAmalID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [GarmetraAmalID] bigint NULL DEFAULT 0
@@ -1702,31 +1455,33 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ItemID') IS NULL ALTER TABLE [dbo].[TblF
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ItemName') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ItemName] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'JardCalcVersion') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [JardCalcVersion] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'KhedmaDate') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [KhedmaDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Kmia') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Kmia] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Kmia') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Kmia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'KmiaJard') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [KmiaJard] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'KmiaPay') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [KmiaPay] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'KmiaShra') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [KmiaShra] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'KmiaPay') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [KmiaPay] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'KmiaShra') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [KmiaShra] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'LabMahlolNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [LabMahlolNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'LabResult') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [LabResult] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'LineIndex') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [LineIndex] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ManualExpenseAllocation') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ManualExpenseAllocation] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'MarbleGroupID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [MarbleGroupID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'MarbleUnitName') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [MarbleUnitName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'MaxUnitKmia') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [MaxUnitKmia] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'MaxUnitKmia') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [MaxUnitKmia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'MedicalServiceID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [MedicalServiceID] uniqueidentifier NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'MontajItemNisba') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [MontajItemNisba] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'MontajItemNisba') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [MontajItemNisba] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Note') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Note] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Printed') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Printed] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Printed') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Printed] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ProjectID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ProjectID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ProjectItemID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ProjectItemID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'QaidID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [QaidID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'RecNote') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [RecNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Sar') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Sar] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'SilaLineOrder') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [SilaLineOrder] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'SlahiaDate') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [SlahiaDate] date NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'StoreID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [StoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'StoreName') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [StoreName] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Sum') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Sum] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'SumAlmadfo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [SumAlmadfo] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'SumAlmadfo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [SumAlmadfo] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'TreeCostID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [TreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'UnitID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [UnitID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'UnitKmia') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [UnitKmia] decimal(18,3) NULL DEFAULT 0
@@ -1775,6 +1530,7 @@ IF OBJECT_ID(N'dbo.TblFinancialTxn', N'U') IS NULL CREATE TABLE [dbo].[TblFinanc
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
     [FinancialTxnID] bigint NULL DEFAULT 0,
     [HeaderTreeCostID] bigint NULL DEFAULT 0,
     [HeaderTreeID] bigint NULL DEFAULT 0,
@@ -1784,7 +1540,7 @@ IF OBJECT_ID(N'dbo.TblFinancialTxn', N'U') IS NULL CREATE TABLE [dbo].[TblFinanc
     [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidID] bigint NULL DEFAULT 0,
     [ReminderDate] datetime NULL,
-    [ReminderLeadMinutes] bigint NULL DEFAULT 0,
+    [ReminderLeadMinutes] int NULL DEFAULT 0,
     [ReminderNote] nvarchar(max) NULL,
     [ReminderOpenedDate] datetime NULL,
     [ReminderTime] datetime NULL,
@@ -1808,6 +1564,7 @@ IF COL_LENGTH(N'dbo.TblFinancialTxn', N'DocumentWait') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'EditDate') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'EditTime') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'EditUser') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFinancialTxn', N'Family') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [Family] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'FinancialTxnID') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [FinancialTxnID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'HeaderTreeCostID') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [HeaderTreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'HeaderTreeID') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [HeaderTreeID] bigint NULL DEFAULT 0
@@ -1817,7 +1574,7 @@ IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ProjectID') IS NULL ALTER TABLE [dbo].[T
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ProjectItemID') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ProjectItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'QaidID') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [QaidID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderDate') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderLeadMinutes') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderLeadMinutes] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderLeadMinutes') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderLeadMinutes] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderNote') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderOpenedDate') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderOpenedDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderTime') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderTime] datetime NULL
@@ -1859,7 +1616,7 @@ IF OBJECT_ID(N'dbo.TblGarmetraAmal', N'U') IS NULL CREATE TABLE [dbo].[TblGarmet
     [FatoraType] bigint NULL DEFAULT 0,
     [GarmetraAmalCost] decimal(18,3) NULL DEFAULT 0,
     [GarmetraAmalDateClose] nvarchar(250) NULL,
-    [GarmetraAmalDateFinish] nvarchar(250) NULL,
+    [GarmetraAmalDateFinish] datetime NULL,
     [GarmetraAmalID] bigint NULL DEFAULT 0,
     [GarmetraAmalName] nvarchar(250) NULL,
     [GarmetraAmalState] bigint NULL DEFAULT 0,
@@ -1869,6 +1626,7 @@ IF OBJECT_ID(N'dbo.TblGarmetraAmal', N'U') IS NULL CREATE TABLE [dbo].[TblGarmet
     [OrderFatoraID] bigint NULL DEFAULT 0,
     [OrderSheetID] bigint NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
+    [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidID_GarmetraAmalClose] bigint NULL DEFAULT 0,
     [QaidID_GarmetraAmalCost] bigint NULL DEFAULT 0,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -1890,7 +1648,7 @@ IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'FatoraID') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'FatoraType') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [FatoraType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'GarmetraAmalCost') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [GarmetraAmalCost] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'GarmetraAmalDateClose') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [GarmetraAmalDateClose] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'GarmetraAmalDateFinish') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [GarmetraAmalDateFinish] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'GarmetraAmalDateFinish') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [GarmetraAmalDateFinish] datetime NULL
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'GarmetraAmalID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [GarmetraAmalID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'GarmetraAmalName') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [GarmetraAmalName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'GarmetraAmalState') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [GarmetraAmalState] bigint NULL DEFAULT 0
@@ -1900,6 +1658,7 @@ IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'ItemID') IS NULL ALTER TABLE [dbo].[TblG
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'OrderFatoraID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [OrderFatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'OrderSheetID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [OrderSheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'ProjectID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [ProjectID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'ProjectItemID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [ProjectItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'QaidID_GarmetraAmalClose') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [QaidID_GarmetraAmalClose] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'QaidID_GarmetraAmalCost') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [QaidID_GarmetraAmalCost] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -1912,11 +1671,11 @@ IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'UnitID') IS NULL ALTER TABLE [dbo].[TblG
 IF OBJECT_ID(N'dbo.TblGarmetraAmalAndTree', N'U') IS NULL CREATE TABLE [dbo].[TblGarmetraAmalAndTree] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AmalNote] nvarchar(max) NULL,
-    [AmalQema] nvarchar(250) NULL,
+    [AmalQema] decimal(18,3) NULL DEFAULT 0,
     [AmalTreeID] bigint NULL DEFAULT 0,
     [GarmetraAmalID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblGarmetraAmalAndTree', N'AmalNote') IS NULL ALTER TABLE [dbo].[TblGarmetraAmalAndTree] ADD [AmalNote] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblGarmetraAmalAndTree', N'AmalQema') IS NULL ALTER TABLE [dbo].[TblGarmetraAmalAndTree] ADD [AmalQema] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblGarmetraAmalAndTree', N'AmalQema') IS NULL ALTER TABLE [dbo].[TblGarmetraAmalAndTree] ADD [AmalQema] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmalAndTree', N'AmalTreeID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmalAndTree] ADD [AmalTreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmalAndTree', N'GarmetraAmalID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmalAndTree] ADD [GarmetraAmalID] bigint NULL DEFAULT 0
 
@@ -1924,10 +1683,10 @@ IF COL_LENGTH(N'dbo.TblGarmetraAmalAndTree', N'GarmetraAmalID') IS NULL ALTER TA
 IF OBJECT_ID(N'dbo.TblGeneralArchiveAcl', N'U') IS NULL CREATE TABLE [dbo].[TblGeneralArchiveAcl] (
     [FolderID] bigint NULL DEFAULT 0,
     [GroupNo] bigint NULL DEFAULT 0,
-    [Rights] bigint NULL DEFAULT 0)
+    [Rights] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblGeneralArchiveAcl', N'FolderID') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveAcl] ADD [FolderID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGeneralArchiveAcl', N'GroupNo') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveAcl] ADD [GroupNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblGeneralArchiveAcl', N'Rights') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveAcl] ADD [Rights] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblGeneralArchiveAcl', N'Rights') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveAcl] ADD [Rights] decimal(18,3) NULL DEFAULT 0
 
 --[TblGeneralArchiveFile]
 IF OBJECT_ID(N'dbo.TblGeneralArchiveFile', N'U') IS NULL CREATE TABLE [dbo].[TblGeneralArchiveFile] (
@@ -1961,8 +1720,10 @@ IF COL_LENGTH(N'dbo.TblGeneralArchiveFolder', N'SaveUser') IS NULL ALTER TABLE [
 
 --[TblGroupAndSheet]
 IF OBJECT_ID(N'dbo.TblGroupAndSheet', N'U') IS NULL CREATE TABLE [dbo].[TblGroupAndSheet] (
+    [DocumentType] bigint NULL DEFAULT 0,
     [GroupNo] bigint NULL DEFAULT 0,
     [SheetID] bigint NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblGroupAndSheet', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblGroupAndSheet] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGroupAndSheet', N'GroupNo') IS NULL ALTER TABLE [dbo].[TblGroupAndSheet] ADD [GroupNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGroupAndSheet', N'SheetID') IS NULL ALTER TABLE [dbo].[TblGroupAndSheet] ADD [SheetID] bigint NULL DEFAULT 0
 
@@ -2022,15 +1783,23 @@ IF COL_LENGTH(N'dbo.TblHospitalTemplateState', N'TemplateVersion') IS NULL ALTER
 IF OBJECT_ID(N'dbo.TblInfo', N'U') IS NULL CREATE TABLE [dbo].[TblInfo] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Adress] nvarchar(max) NULL,
+    [Adress_2] nvarchar(max) NULL,
     [ClientName] nvarchar(250) NULL,
     [ImagePath] nvarchar(250) NULL,
+    [Note] nvarchar(max) NULL,
     [SubTitel] nvarchar(250) NULL,
-    [Titel] nvarchar(250) NULL)
+    [SubTitel_2] nvarchar(250) NULL,
+    [Titel] nvarchar(250) NULL,
+    [Titel_2] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblInfo', N'Adress') IS NULL ALTER TABLE [dbo].[TblInfo] ADD [Adress] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblInfo', N'Adress_2') IS NULL ALTER TABLE [dbo].[TblInfo] ADD [Adress_2] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblInfo', N'ClientName') IS NULL ALTER TABLE [dbo].[TblInfo] ADD [ClientName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblInfo', N'ImagePath') IS NULL ALTER TABLE [dbo].[TblInfo] ADD [ImagePath] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblInfo', N'Note') IS NULL ALTER TABLE [dbo].[TblInfo] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblInfo', N'SubTitel') IS NULL ALTER TABLE [dbo].[TblInfo] ADD [SubTitel] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblInfo', N'SubTitel_2') IS NULL ALTER TABLE [dbo].[TblInfo] ADD [SubTitel_2] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblInfo', N'Titel') IS NULL ALTER TABLE [dbo].[TblInfo] ADD [Titel] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblInfo', N'Titel_2') IS NULL ALTER TABLE [dbo].[TblInfo] ADD [Titel_2] nvarchar(250) NULL
 
 --[TblInventoryEffectiveMovementLink]
 IF OBJECT_ID(N'dbo.TblInventoryEffectiveMovementLink', N'U') IS NULL CREATE TABLE [dbo].[TblInventoryEffectiveMovementLink] (
@@ -2046,6 +1815,7 @@ IF OBJECT_ID(N'dbo.TblInventoryEffectiveMovementLink', N'U') IS NULL CREATE TABL
     [OriginDocumentType] bigint NULL DEFAULT 0,
     [OriginFatoraID] bigint NULL DEFAULT 0,
     [RecordedBy] nvarchar(250) NULL,
+    [SheetID] bigint NULL DEFAULT 0,
     [SourceDocumentType] bigint NULL DEFAULT 0,
     [SourceFatoraID] bigint NULL DEFAULT 0,
     [SourceJardSessionLineID] bigint NULL DEFAULT 0,
@@ -2063,6 +1833,7 @@ IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'NominalDate') IS NULL 
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'OriginDocumentType') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [OriginDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'OriginFatoraID') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [OriginFatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'RecordedBy') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [RecordedBy] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'SheetID') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [SheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'SourceDocumentType') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [SourceDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'SourceFatoraID') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [SourceFatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'SourceJardSessionLineID') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [SourceJardSessionLineID] bigint NULL DEFAULT 0
@@ -2075,7 +1846,7 @@ IF OBJECT_ID(N'dbo.TblInventoryRevaluationAudit', N'U') IS NULL CREATE TABLE [db
     [MovementID] bigint NULL DEFAULT 0,
     [NewCostTotal] decimal(18,3) NULL DEFAULT 0,
     [NewUnitCost] decimal(18,3) NULL DEFAULT 0,
-    [OccurredAt] datetime NULL,
+    [OccurredAt] datetime2(7) NULL,
     [OldCostTotal] decimal(18,3) NULL DEFAULT 0,
     [OldUnitCost] decimal(18,3) NULL DEFAULT 0,
     [TriggerDocumentType] bigint NULL DEFAULT 0,
@@ -2084,7 +1855,7 @@ IF OBJECT_ID(N'dbo.TblInventoryRevaluationAudit', N'U') IS NULL CREATE TABLE [db
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'MovementID') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [MovementID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'NewCostTotal') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [NewCostTotal] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'NewUnitCost') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [NewUnitCost] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'OccurredAt') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [OccurredAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'OccurredAt') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [OccurredAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'OldCostTotal') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [OldCostTotal] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'OldUnitCost') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [OldUnitCost] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'TriggerDocumentType') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [TriggerDocumentType] bigint NULL DEFAULT 0
@@ -2180,17 +1951,19 @@ IF COL_LENGTH(N'dbo.TblInvoicePaymentPreference', N'ShowPaymentForm') IS NULL AL
 IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [ItemID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Attribute] nvarchar(250) NULL,
-    [CarHajez] nvarchar(250) NULL,
+    [Balance] decimal(18,3) NULL DEFAULT 0,
+    [CarHajez] decimal(18,3) NULL DEFAULT 0,
     [CarHajezDate] datetime NULL,
     [CarHajezName] nvarchar(250) NULL,
     [CarIDNo] nvarchar(250) NULL,
-    [CarSale] nvarchar(250) NULL,
+    [CarSale] decimal(18,3) NULL DEFAULT 0,
     [CarSaleDate] datetime NULL,
     [CarSaleName] nvarchar(250) NULL,
     [CarStore] nvarchar(250) NULL,
     [CarStoreDate] datetime NULL,
     [CarStoreName] nvarchar(250) NULL,
     [CarYearMade] nvarchar(250) NULL,
+    [CategoryID] bigint NULL DEFAULT 0,
     [CollapsedName] nvarchar(250) NULL,
     [DefultItemBarcode] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
@@ -2207,13 +1980,14 @@ IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [IsMorajaa] bit NULL DEFAULT 0,
     [IsRoom] bit NULL DEFAULT 0,
     [ItemAlwasf] nvarchar(max) NULL,
+    [ItemBarcode] nvarchar(250) NULL,
     [ItemBarPrinter] nvarchar(250) NULL,
     [ItemCost] decimal(21,6) NULL DEFAULT 0,
     [ItemCurrID] bigint NULL DEFAULT 0,
     [ItemForma] nvarchar(250) NULL,
     [ItemFullName] nvarchar(250) NULL,
-    [ItemHasSerialNumber] nvarchar(250) NULL,
-    [ItemHasSlahia] nvarchar(250) NULL,
+    [ItemHasSerialNumber] decimal(18,3) NULL DEFAULT 0,
+    [ItemHasSlahia] decimal(18,3) NULL DEFAULT 0,
     [ItemImage] varbinary(max) NULL,
     [ItemKham1] nvarchar(250) NULL,
     [ItemKham1Wazn] decimal(18,3) NULL DEFAULT 0,
@@ -2222,18 +1996,18 @@ IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [ItemKham3] nvarchar(250) NULL,
     [ItemKham3Wazn] decimal(18,3) NULL DEFAULT 0,
     [ItemKlasheh] nvarchar(250) NULL,
-    [ItemMelsavel] nvarchar(250) NULL,
-    [ItemMelsavelLow] nvarchar(250) NULL,
+    [ItemMelsavel] decimal(18,3) NULL DEFAULT 0,
+    [ItemMelsavelLow] decimal(18,3) NULL DEFAULT 0,
     [ItemName] nvarchar(max) NULL,
-    [ItemNo] bigint NULL DEFAULT 0,
+    [ItemNo] nvarchar(250) NULL,
     [ItemNote] nvarchar(max) NULL,
-    [ItemOnPay] nvarchar(250) NULL,
+    [ItemOnPay] decimal(18,3) NULL DEFAULT 0,
     [ItemSar] decimal(18,3) NULL DEFAULT 0,
     [ItemSarJ] decimal(18,3) NULL DEFAULT 0,
     [ItemSarJJ] decimal(18,3) NULL DEFAULT 0,
     [ItemSecondName] nvarchar(250) NULL,
-    [ItemStopHaraka] nvarchar(250) NULL,
-    [ItemStopPay] nvarchar(250) NULL,
+    [ItemStopHaraka] decimal(18,3) NULL DEFAULT 0,
+    [ItemStopPay] decimal(18,3) NULL DEFAULT 0,
     [ItemTalabyaPrinter] nvarchar(250) NULL,
     [ItemType] bigint NULL DEFAULT 0,
     [ItemWarning] nvarchar(250) NULL,
@@ -2245,26 +2019,33 @@ IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [MontajColor3] nvarchar(250) NULL,
     [MontajColor4] nvarchar(250) NULL,
     [MontajColor5] nvarchar(250) NULL,
+    [Name] nvarchar(250) NULL,
     [RoomCareType] bigint NULL DEFAULT 0,
-    [RoomCount] bigint NULL DEFAULT 0,
+    [RoomCount] int NULL DEFAULT 0,
     [RoomFloor] nvarchar(250) NULL,
-    [RoomNo] bigint NULL DEFAULT 0,
-    [RoomStatus] nvarchar(250) NULL,
+    [RoomNo] nvarchar(250) NULL,
+    [RoomStatus] decimal(18,3) NULL DEFAULT 0,
     [RoomType] bigint NULL DEFAULT 0,
     [SmartDeviceID] bigint NULL DEFAULT 0,
-    [Stock] nvarchar(250) NULL)
+    [SortOrder] int NULL DEFAULT 0,
+    [Stock] nvarchar(250) NULL,
+    [TreeID] bigint NULL DEFAULT 0,
+    [UnitID] bigint NULL DEFAULT 0,
+    [Value] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblItem', N'Attribute') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Attribute] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'CarHajez') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarHajez] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'Balance') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Balance] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'CarHajez') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarHajez] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'CarHajezDate') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarHajezDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CarHajezName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarHajezName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CarIDNo') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarIDNo] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'CarSale') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarSale] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'CarSale') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarSale] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'CarSaleDate') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarSaleDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CarSaleName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarSaleName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CarStore') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarStore] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CarStoreDate') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarStoreDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CarStoreName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarStoreName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CarYearMade') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarYearMade] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'CategoryID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CategoryID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'CollapsedName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CollapsedName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'DefultItemBarcode') IS NULL ALTER TABLE [dbo].[TblItem] ADD [DefultItemBarcode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'Del') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Del] int NULL DEFAULT 0
@@ -2281,13 +2062,14 @@ IF COL_LENGTH(N'dbo.TblItem', N'IsKashf') IS NULL ALTER TABLE [dbo].[TblItem] AD
 IF COL_LENGTH(N'dbo.TblItem', N'IsMorajaa') IS NULL ALTER TABLE [dbo].[TblItem] ADD [IsMorajaa] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'IsRoom') IS NULL ALTER TABLE [dbo].[TblItem] ADD [IsRoom] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemAlwasf') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemAlwasf] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'ItemBarcode') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemBarcode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemBarPrinter') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemBarPrinter] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemCost') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemCost] decimal(21,6) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemCurrID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemCurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemForma') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemForma] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemFullName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemFullName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'ItemHasSerialNumber') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemHasSerialNumber] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'ItemHasSlahia') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemHasSlahia] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'ItemHasSerialNumber') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemHasSerialNumber] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'ItemHasSlahia') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemHasSlahia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemImage') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemImage] varbinary(max) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemKham1') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemKham1] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemKham1Wazn') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemKham1Wazn] decimal(18,3) NULL DEFAULT 0
@@ -2296,18 +2078,18 @@ IF COL_LENGTH(N'dbo.TblItem', N'ItemKham2Wazn') IS NULL ALTER TABLE [dbo].[TblIt
 IF COL_LENGTH(N'dbo.TblItem', N'ItemKham3') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemKham3] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemKham3Wazn') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemKham3Wazn] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemKlasheh') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemKlasheh] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'ItemMelsavel') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemMelsavel] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'ItemMelsavelLow') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemMelsavelLow] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'ItemMelsavel') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemMelsavel] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'ItemMelsavelLow') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemMelsavelLow] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemName] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'ItemNo') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'ItemNo') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemNote') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemNote] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'ItemOnPay') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemOnPay] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'ItemOnPay') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemOnPay] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemSar') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemSar] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemSarJ') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemSarJ] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemSarJJ') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemSarJJ] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemSecondName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemSecondName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'ItemStopHaraka') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemStopHaraka] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'ItemStopPay') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemStopPay] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'ItemStopHaraka') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemStopHaraka] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'ItemStopPay') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemStopPay] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemTalabyaPrinter') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemTalabyaPrinter] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemType') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemWarning') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemWarning] nvarchar(250) NULL
@@ -2319,33 +2101,31 @@ IF COL_LENGTH(N'dbo.TblItem', N'MontajColor2') IS NULL ALTER TABLE [dbo].[TblIte
 IF COL_LENGTH(N'dbo.TblItem', N'MontajColor3') IS NULL ALTER TABLE [dbo].[TblItem] ADD [MontajColor3] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'MontajColor4') IS NULL ALTER TABLE [dbo].[TblItem] ADD [MontajColor4] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'MontajColor5') IS NULL ALTER TABLE [dbo].[TblItem] ADD [MontajColor5] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'Name') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'RoomCareType') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomCareType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblItem', N'RoomCount') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'RoomCount') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'RoomFloor') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomFloor] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItem', N'RoomNo') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblItem', N'RoomStatus') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomStatus] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'RoomNo') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomNo] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'RoomStatus') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomStatus] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'RoomType') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'SmartDeviceID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [SmartDeviceID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'SortOrder') IS NULL ALTER TABLE [dbo].[TblItem] ADD [SortOrder] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'Stock') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Stock] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'TreeID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [TreeID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'UnitID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [UnitID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'Value') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Value] decimal(18,3) NULL DEFAULT 0
 
 --[TblItemGift]
 IF OBJECT_ID(N'dbo.TblItemGift', N'U') IS NULL CREATE TABLE [dbo].[TblItemGift] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ItemID] bigint NULL DEFAULT 0,
     [ItemIDGift] nvarchar(250) NULL,
-    [ItemKmiaGift] nvarchar(250) NULL,
-    [ItemKmiaToGift] nvarchar(250) NULL)
+    [ItemKmiaGift] decimal(18,3) NULL DEFAULT 0,
+    [ItemKmiaToGift] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblItemGift', N'ItemID') IS NULL ALTER TABLE [dbo].[TblItemGift] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItemGift', N'ItemIDGift') IS NULL ALTER TABLE [dbo].[TblItemGift] ADD [ItemIDGift] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItemGift', N'ItemKmiaGift') IS NULL ALTER TABLE [dbo].[TblItemGift] ADD [ItemKmiaGift] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItemGift', N'ItemKmiaToGift') IS NULL ALTER TABLE [dbo].[TblItemGift] ADD [ItemKmiaToGift] nvarchar(250) NULL
-
---[TblItemImportLedger]
-IF OBJECT_ID(N'dbo.TblItemImportLedger', N'U') IS NULL CREATE TABLE [dbo].[TblItemImportLedger] (
-    [EntityType] bigint NULL DEFAULT 0,
-    [ImportBatchKey] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblItemImportLedger', N'EntityType') IS NULL ALTER TABLE [dbo].[TblItemImportLedger] ADD [EntityType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblItemImportLedger', N'ImportBatchKey') IS NULL ALTER TABLE [dbo].[TblItemImportLedger] ADD [ImportBatchKey] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItemGift', N'ItemKmiaGift') IS NULL ALTER TABLE [dbo].[TblItemGift] ADD [ItemKmiaGift] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItemGift', N'ItemKmiaToGift') IS NULL ALTER TABLE [dbo].[TblItemGift] ADD [ItemKmiaToGift] decimal(18,3) NULL DEFAULT 0
 
 --[TblItemShortcutButton]
 IF OBJECT_ID(N'dbo.TblItemShortcutButton', N'U') IS NULL CREATE TABLE [dbo].[TblItemShortcutButton] (
@@ -2419,8 +2199,8 @@ IF COL_LENGTH(N'dbo.TblItemShortcutPage', N'SheetID') IS NULL ALTER TABLE [dbo].
 IF OBJECT_ID(N'dbo.TblKhedma', N'U') IS NULL CREATE TABLE [dbo].[TblKhedma] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Advice] nvarchar(250) NULL,
-    [Alkhasm] nvarchar(250) NULL,
-    [Alsafy] nvarchar(250) NULL,
+    [Alkhasm] decimal(18,3) NULL DEFAULT 0,
+    [Alsafy] decimal(18,3) NULL DEFAULT 0,
     [ChCompany] bit NULL DEFAULT 0,
     [ChPrivate] bit NULL DEFAULT 0,
     [ComNo] bigint NULL DEFAULT 0,
@@ -2433,6 +2213,7 @@ IF OBJECT_ID(N'dbo.TblKhedma', N'U') IS NULL CREATE TABLE [dbo].[TblKhedma] (
     [EditUser] bigint NULL DEFAULT 0,
     [EiadaNo] bigint NULL DEFAULT 0,
     [EnterNo] bigint NULL DEFAULT 0,
+    [EsalDon] nvarchar(250) NULL,
     [EsalNo] bigint NULL DEFAULT 0,
     [Examination] nvarchar(250) NULL,
     [FatoraID] bigint NULL DEFAULT 0,
@@ -2447,7 +2228,8 @@ IF OBJECT_ID(N'dbo.TblKhedma', N'U') IS NULL CREATE TABLE [dbo].[TblKhedma] (
     [PayMethod] nvarchar(250) NULL,
     [Prescription] nvarchar(250) NULL,
     [QaidID] bigint NULL DEFAULT 0,
-    [RoomChargeEnterNo] bigint NULL DEFAULT 0,
+    [RequestedDate] datetime NULL,
+    [RoomChargeEnterNo] bigint NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -2458,13 +2240,13 @@ IF OBJECT_ID(N'dbo.TblKhedma', N'U') IS NULL CREATE TABLE [dbo].[TblKhedma] (
     [TotalAlmadfo] decimal(18,3) NULL DEFAULT 0,
     [UltraSound] nvarchar(250) NULL,
     [UserName] nvarchar(250) NULL,
-    [VisitDon] nvarchar(250) NULL,
+    [VisitDon] decimal(18,3) NULL DEFAULT 0,
     [VisitFatra] nvarchar(250) NULL,
     [VisitNo] bigint NULL DEFAULT 0,
-    [VisitType] bigint NULL DEFAULT 0)
+    [VisitType] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblKhedma', N'Advice') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Advice] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblKhedma', N'Alkhasm') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Alkhasm] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblKhedma', N'Alsafy') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Alsafy] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblKhedma', N'Alkhasm') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Alkhasm] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblKhedma', N'Alsafy') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Alsafy] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'ChCompany') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [ChCompany] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'ChPrivate') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [ChPrivate] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'ComNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [ComNo] bigint NULL DEFAULT 0
@@ -2477,6 +2259,7 @@ IF COL_LENGTH(N'dbo.TblKhedma', N'EditDate') IS NULL ALTER TABLE [dbo].[TblKhedm
 IF COL_LENGTH(N'dbo.TblKhedma', N'EditUser') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [EiadaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'EnterNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [EnterNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblKhedma', N'EsalDon') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [EsalDon] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'EsalNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [EsalNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'Examination') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Examination] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [FatoraID] bigint NULL DEFAULT 0
@@ -2491,7 +2274,8 @@ IF COL_LENGTH(N'dbo.TblKhedma', N'PatientHistory') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblKhedma', N'PayMethod') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [PayMethod] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'Prescription') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Prescription] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'QaidID') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [QaidID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblKhedma', N'RoomChargeEnterNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [RoomChargeEnterNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblKhedma', N'RequestedDate') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [RequestedDate] datetime NULL
+IF COL_LENGTH(N'dbo.TblKhedma', N'RoomChargeEnterNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [RoomChargeEnterNo] bigint NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -2502,10 +2286,10 @@ IF COL_LENGTH(N'dbo.TblKhedma', N'Total') IS NULL ALTER TABLE [dbo].[TblKhedma] 
 IF COL_LENGTH(N'dbo.TblKhedma', N'TotalAlmadfo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [TotalAlmadfo] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'UltraSound') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [UltraSound] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'UserName') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [UserName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblKhedma', N'VisitDon') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [VisitDon] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblKhedma', N'VisitDon') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [VisitDon] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'VisitFatra') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [VisitFatra] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'VisitNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [VisitNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblKhedma', N'VisitType') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [VisitType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblKhedma', N'VisitType') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [VisitType] nvarchar(250) NULL
 
 --[TblLabAssayProfile]
 IF OBJECT_ID(N'dbo.TblLabAssayProfile', N'U') IS NULL CREATE TABLE [dbo].[TblLabAssayProfile] (
@@ -2587,7 +2371,7 @@ IF OBJECT_ID(N'dbo.TblLabDeviceMessage', N'U') IS NULL CREATE TABLE [dbo].[TblLa
     [ProcessingID] bigint NULL DEFAULT 0,
     [RawHash] nvarchar(250) NULL,
     [RawText] nvarchar(max) NULL,
-    [ReceivedAt] datetime NULL,
+    [ReceivedAt] datetime2(7) NULL,
     [RemoteIp] nvarchar(250) NULL,
     [SampleID] bigint NULL DEFAULT 0,
     [Status] nvarchar(250) NULL,
@@ -2601,7 +2385,7 @@ IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ParsedAt') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ProcessingID') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [ProcessingID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'RawHash') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [RawHash] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'RawText') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [RawText] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ReceivedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [ReceivedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ReceivedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [ReceivedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'RemoteIp') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [RemoteIp] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'SampleID') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [SampleID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'Status') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [Status] nvarchar(250) NULL
@@ -2610,7 +2394,7 @@ IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'TotalLength') IS NULL ALTER TABLE [d
 --[TblLabDeviceResult]
 IF OBJECT_ID(N'dbo.TblLabDeviceResult', N'U') IS NULL CREATE TABLE [dbo].[TblLabDeviceResult] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AnalyzedAt] datetime NULL,
+    [AnalyzedAt] datetime2(7) NULL,
     [AppliedReportID] bigint NULL DEFAULT 0,
     [ConvertedValue] decimal(18,3) NULL DEFAULT 0,
     [DeviceCode] nvarchar(250) NULL,
@@ -2630,7 +2414,7 @@ IF OBJECT_ID(N'dbo.TblLabDeviceResult', N'U') IS NULL CREATE TABLE [dbo].[TblLab
     [StatusReason] nvarchar(max) NULL,
     [TargetUnit] nvarchar(250) NULL,
     [TemplateFieldID] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'AnalyzedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [AnalyzedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'AnalyzedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [AnalyzedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'AppliedReportID') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [AppliedReportID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'ConvertedValue') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [ConvertedValue] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'DeviceCode') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [DeviceCode] nvarchar(250) NULL
@@ -2664,11 +2448,13 @@ IF OBJECT_ID(N'dbo.TblLabExternalRequest', N'U') IS NULL CREATE TABLE [dbo].[Tbl
     [EiadaNo] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [PostedQaidID] bigint NULL DEFAULT 0,
+    [RequestedDate] datetime NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [Sex] nvarchar(250) NULL,
     [SickNo] bigint NULL DEFAULT 0,
+    [SourceEncounterID] bigint NULL DEFAULT 0,
     [SupplierTreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'BirthDate') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [BirthDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'CaseName') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [CaseName] nvarchar(250) NULL
@@ -2680,11 +2466,13 @@ IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'EditUser') IS NULL ALTER TABLE [db
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [EiadaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'Note') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'PostedQaidID') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [PostedQaidID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'RequestedDate') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [RequestedDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'Sex') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [Sex] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SickNo') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SickNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SourceEncounterID') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SourceEncounterID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SupplierTreeID') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SupplierTreeID] bigint NULL DEFAULT 0
 
 --[TblLabInstrument]
@@ -2703,7 +2491,7 @@ IF OBJECT_ID(N'dbo.TblLabInstrument', N'U') IS NULL CREATE TABLE [dbo].[TblLabIn
     [IsActive] bit NULL DEFAULT 0,
     [IsListening] bit NULL DEFAULT 0,
     [LastMessageAt] datetime NULL,
-    [ListenPort] nvarchar(250) NULL,
+    [ListenPort] decimal(18,3) NULL DEFAULT 0,
     [ModelName] nvarchar(250) NULL,
     [Protocol] nvarchar(250) NULL,
     [SaveDate] date NULL,
@@ -2723,7 +2511,7 @@ IF COL_LENGTH(N'dbo.TblLabInstrument', N'InstrumentName') IS NULL ALTER TABLE [d
 IF COL_LENGTH(N'dbo.TblLabInstrument', N'IsActive') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [IsActive] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabInstrument', N'IsListening') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [IsListening] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabInstrument', N'LastMessageAt') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [LastMessageAt] datetime NULL
-IF COL_LENGTH(N'dbo.TblLabInstrument', N'ListenPort') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [ListenPort] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblLabInstrument', N'ListenPort') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [ListenPort] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabInstrument', N'ModelName') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [ModelName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabInstrument', N'Protocol') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [Protocol] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabInstrument', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabInstrument] ADD [SaveDate] date NULL
@@ -2759,7 +2547,8 @@ IF OBJECT_ID(N'dbo.TblLabNormalValue', N'U') IS NULL CREATE TABLE [dbo].[TblLabN
     [EiadaNo] bigint NULL DEFAULT 0,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
-    [LabMahlolNo] bigint NULL DEFAULT 0)
+    [LabMahlolNo] bigint NULL DEFAULT 0,
+    [LabNormalValue] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'Del') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [DeleteUser] bigint NULL DEFAULT 0
@@ -2767,12 +2556,13 @@ IF COL_LENGTH(N'dbo.TblLabNormalValue', N'EiadaNo') IS NULL ALTER TABLE [dbo].[T
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'EiadaTypeNo') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [EiadaTypeNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'ItemID') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'LabMahlolNo') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [LabMahlolNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabNormalValue', N'LabNormalValue') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [LabNormalValue] decimal(18,3) NULL DEFAULT 0
 
 --[TblLabProfileReference]
 IF OBJECT_ID(N'dbo.TblLabProfileReference', N'U') IS NULL CREATE TABLE [dbo].[TblLabProfileReference] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AgeFromDays] bigint NULL DEFAULT 0,
-    [AgeToDays] bigint NULL DEFAULT 0,
+    [AgeFromDays] int NULL DEFAULT 0,
+    [AgeToDays] int NULL DEFAULT 0,
     [CriticalHigh] nvarchar(250) NULL,
     [CriticalLow] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
@@ -2787,8 +2577,8 @@ IF OBJECT_ID(N'dbo.TblLabProfileReference', N'U') IS NULL CREATE TABLE [dbo].[Tb
     [SaveUser] bigint NULL DEFAULT 0,
     [Sex] nvarchar(250) NULL,
     [SourceNote] nvarchar(max) NULL)
-IF COL_LENGTH(N'dbo.TblLabProfileReference', N'AgeFromDays') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [AgeFromDays] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabProfileReference', N'AgeToDays') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [AgeToDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabProfileReference', N'AgeFromDays') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [AgeFromDays] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabProfileReference', N'AgeToDays') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [AgeToDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabProfileReference', N'CriticalHigh') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [CriticalHigh] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabProfileReference', N'CriticalLow') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [CriticalLow] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabProfileReference', N'Del') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [Del] int NULL DEFAULT 0
@@ -2813,7 +2603,7 @@ IF OBJECT_ID(N'dbo.TblLabQcRecord', N'U') IS NULL CREATE TABLE [dbo].[TblLabQcRe
     [Passed] nvarchar(250) NULL,
     [ProfileID] bigint NULL DEFAULT 0,
     [ReagentLotID] bigint NULL DEFAULT 0,
-    [RunAt] datetime NULL,
+    [RunAt] datetime2(7) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -2824,7 +2614,7 @@ IF COL_LENGTH(N'dbo.TblLabQcRecord', N'ObservedText') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'Passed') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [Passed] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'ProfileID') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [ProfileID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'ReagentLotID') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [ReagentLotID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabQcRecord', N'RunAt') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [RunAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabQcRecord', N'RunAt') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [RunAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -2836,7 +2626,7 @@ IF OBJECT_ID(N'dbo.TblLabReagentLot', N'U') IS NULL CREATE TABLE [dbo].[TblLabRe
     [Del] int NULL DEFAULT 0,
     [ExpiryDate] datetime NULL,
     [IsActive] bit NULL DEFAULT 0,
-    [LotNumber] bigint NULL DEFAULT 0,
+    [LotNumber] nvarchar(250) NULL,
     [ProfileID] bigint NULL DEFAULT 0,
     [ReagentName] nvarchar(250) NULL,
     [SaveDate] date NULL,
@@ -2845,7 +2635,7 @@ IF OBJECT_ID(N'dbo.TblLabReagentLot', N'U') IS NULL CREATE TABLE [dbo].[TblLabRe
 IF COL_LENGTH(N'dbo.TblLabReagentLot', N'Del') IS NULL ALTER TABLE [dbo].[TblLabReagentLot] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabReagentLot', N'ExpiryDate') IS NULL ALTER TABLE [dbo].[TblLabReagentLot] ADD [ExpiryDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblLabReagentLot', N'IsActive') IS NULL ALTER TABLE [dbo].[TblLabReagentLot] ADD [IsActive] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabReagentLot', N'LotNumber') IS NULL ALTER TABLE [dbo].[TblLabReagentLot] ADD [LotNumber] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabReagentLot', N'LotNumber') IS NULL ALTER TABLE [dbo].[TblLabReagentLot] ADD [LotNumber] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabReagentLot', N'ProfileID') IS NULL ALTER TABLE [dbo].[TblLabReagentLot] ADD [ProfileID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabReagentLot', N'ReagentName') IS NULL ALTER TABLE [dbo].[TblLabReagentLot] ADD [ReagentName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabReagentLot', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabReagentLot] ADD [SaveDate] date NULL
@@ -2909,7 +2699,7 @@ IF COL_LENGTH(N'dbo.TblLabReportGroup', N'SaveUser') IS NULL ALTER TABLE [dbo].[
 --[TblLabResultApproval]
 IF OBJECT_ID(N'dbo.TblLabResultApproval', N'U') IS NULL CREATE TABLE [dbo].[TblLabResultApproval] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ApprovedAt] datetime NULL,
+    [ApprovedAt] datetime2(7) NULL,
     [ApprovedBy] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [EditDate] date NULL,
@@ -2925,7 +2715,7 @@ IF OBJECT_ID(N'dbo.TblLabResultApproval', N'U') IS NULL CREATE TABLE [dbo].[TblL
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblLabResultApproval', N'ApprovedAt') IS NULL ALTER TABLE [dbo].[TblLabResultApproval] ADD [ApprovedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabResultApproval', N'ApprovedAt') IS NULL ALTER TABLE [dbo].[TblLabResultApproval] ADD [ApprovedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabResultApproval', N'ApprovedBy') IS NULL ALTER TABLE [dbo].[TblLabResultApproval] ADD [ApprovedBy] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultApproval', N'Del') IS NULL ALTER TABLE [dbo].[TblLabResultApproval] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultApproval', N'EditDate') IS NULL ALTER TABLE [dbo].[TblLabResultApproval] ADD [EditDate] date NULL
@@ -2945,7 +2735,7 @@ IF COL_LENGTH(N'dbo.TblLabResultApproval', N'SaveUser') IS NULL ALTER TABLE [dbo
 --[TblLabResultLineApproval]
 IF OBJECT_ID(N'dbo.TblLabResultLineApproval', N'U') IS NULL CREATE TABLE [dbo].[TblLabResultLineApproval] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ApprovedAt] datetime NULL,
+    [ApprovedAt] datetime2(7) NULL,
     [ApprovedBy] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [EditDate] date NULL,
@@ -2961,7 +2751,7 @@ IF OBJECT_ID(N'dbo.TblLabResultLineApproval', N'U') IS NULL CREATE TABLE [dbo].[
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [ValueID] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblLabResultLineApproval', N'ApprovedAt') IS NULL ALTER TABLE [dbo].[TblLabResultLineApproval] ADD [ApprovedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabResultLineApproval', N'ApprovedAt') IS NULL ALTER TABLE [dbo].[TblLabResultLineApproval] ADD [ApprovedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabResultLineApproval', N'ApprovedBy') IS NULL ALTER TABLE [dbo].[TblLabResultLineApproval] ADD [ApprovedBy] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultLineApproval', N'Del') IS NULL ALTER TABLE [dbo].[TblLabResultLineApproval] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultLineApproval', N'EditDate') IS NULL ALTER TABLE [dbo].[TblLabResultLineApproval] ADD [EditDate] date NULL
@@ -2992,7 +2782,7 @@ IF OBJECT_ID(N'dbo.TblLabResultReport', N'U') IS NULL CREATE TABLE [dbo].[TblLab
     [MedicalServiceID] uniqueidentifier NULL,
     [Method] nvarchar(250) NULL,
     [NarrativeResult] nvarchar(250) NULL,
-    [PublishedAt] datetime NULL,
+    [PublishedAt] datetime2(7) NULL,
     [ReportGroupName] nvarchar(250) NULL,
     [ReportGroupNote] nvarchar(max) NULL,
     [ReportGroupOrder] bigint NULL DEFAULT 0,
@@ -3017,7 +2807,7 @@ IF COL_LENGTH(N'dbo.TblLabResultReport', N'EnteredBy') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'MedicalServiceID') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [MedicalServiceID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'Method') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [Method] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'NarrativeResult') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [NarrativeResult] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblLabResultReport', N'PublishedAt') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [PublishedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabResultReport', N'PublishedAt') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [PublishedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'ReportGroupName') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [ReportGroupName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'ReportGroupNote') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [ReportGroupNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'ReportGroupOrder') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [ReportGroupOrder] bigint NULL DEFAULT 0
@@ -3071,15 +2861,19 @@ IF OBJECT_ID(N'dbo.TblLabResultTemplateField', N'U') IS NULL CREATE TABLE [dbo].
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [EiadaName] nvarchar(250) NULL,
+    [ExamNo] bigint NULL DEFAULT 0,
     [FieldKey] nvarchar(250) NULL,
     [FieldKind] nvarchar(250) NULL,
     [FieldLabel] nvarchar(250) NULL,
     [GroupName] nvarchar(250) NULL,
     [IsRequired] bit NULL DEFAULT 0,
+    [ItemCode] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [TemplateID] bigint NULL DEFAULT 0,
+    [TemplateTitle] nvarchar(250) NULL,
     [UnitLabel] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'ConfigOptions') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [ConfigOptions] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'Del') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [Del] int NULL DEFAULT 0
@@ -3087,15 +2881,19 @@ IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'DisplayOrder') IS NULL ALTER T
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'EditDate') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'EditTime') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'EditUser') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'EiadaName') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [EiadaName] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'ExamNo') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [ExamNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'FieldKey') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [FieldKey] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'FieldKind') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [FieldKind] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'FieldLabel') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [FieldLabel] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'GroupName') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [GroupName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'IsRequired') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [IsRequired] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'ItemCode') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [ItemCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'TemplateID') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [TemplateID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'TemplateTitle') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [TemplateTitle] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'UnitLabel') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [UnitLabel] nvarchar(250) NULL
 
 --[TblLabResultValue]
@@ -3106,7 +2904,7 @@ IF OBJECT_ID(N'dbo.TblLabResultValue', N'U') IS NULL CREATE TABLE [dbo].[TblLabR
     [DisplayOrder] int NULL DEFAULT 0,
     [ExpectedText] nvarchar(max) NULL,
     [FieldKey] nvarchar(250) NULL,
-    [FieldKind] bigint NULL DEFAULT 0,
+    [FieldKind] nvarchar(250) NULL,
     [FieldLabel] nvarchar(250) NULL,
     [Filled] nvarchar(250) NULL,
     [GroupName] nvarchar(250) NULL,
@@ -3133,7 +2931,7 @@ IF COL_LENGTH(N'dbo.TblLabResultValue', N'Del') IS NULL ALTER TABLE [dbo].[TblLa
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'DisplayOrder') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [DisplayOrder] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'ExpectedText') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [ExpectedText] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'FieldKey') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [FieldKey] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblLabResultValue', N'FieldKind') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [FieldKind] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabResultValue', N'FieldKind') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [FieldKind] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'FieldLabel') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [FieldLabel] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'Filled') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [Filled] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'GroupName') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [GroupName] nvarchar(250) NULL
@@ -3241,8 +3039,8 @@ IF OBJECT_ID(N'dbo.TblLabSpecimen', N'U') IS NULL CREATE TABLE [dbo].[TblLabSpec
     [EditUser] bigint NULL DEFAULT 0,
     [EiadaNo] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [ReceivedAt] datetime NULL,
-    [RejectedAt] datetime NULL,
+    [ReceivedAt] datetime2(7) NULL,
+    [RejectedAt] datetime2(7) NULL,
     [RejectionReason] nvarchar(max) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -3264,8 +3062,8 @@ IF COL_LENGTH(N'dbo.TblLabSpecimen', N'EditTime') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'EditUser') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [EiadaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [FatoraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabSpecimen', N'ReceivedAt') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [ReceivedAt] datetime NULL
-IF COL_LENGTH(N'dbo.TblLabSpecimen', N'RejectedAt') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [RejectedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabSpecimen', N'ReceivedAt') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [ReceivedAt] datetime2(7) NULL
+IF COL_LENGTH(N'dbo.TblLabSpecimen', N'RejectedAt') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [RejectedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'RejectionReason') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [RejectionReason] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [SaveTime] time(7) NULL
@@ -3369,16 +3167,16 @@ IF COL_LENGTH(N'dbo.TblLabTubeType', N'TubeName') IS NULL ALTER TABLE [dbo].[Tbl
 
 --[TblMainDeviceClaim]
 IF OBJECT_ID(N'dbo.TblMainDeviceClaim', N'U') IS NULL CREATE TABLE [dbo].[TblMainDeviceClaim] (
-    [ClaimedUtc] datetime NULL,
+    [ClaimedUtc] datetime2(7) NULL,
     [DeviceFingerprint] nvarchar(250) NULL,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
-    [Generation] nvarchar(250) NULL,
+    [Generation] decimal(18,3) NULL DEFAULT 0,
     [HostMode] nvarchar(250) NULL,
     [Id] tinyint NULL DEFAULT 0,
     [LastBackupState] bigint NULL DEFAULT 0,
-    [LastBackupUtc] datetime NULL,
-    [LastHeartbeatUtc] datetime NULL,
+    [LastBackupUtc] datetime2(7) NULL,
+    [LastHeartbeatUtc] datetime2(7) NULL,
     [LeaseUntilUtc] datetime NULL,
     [LicenseKind] bigint NULL DEFAULT 0,
     [MachineName] nvarchar(250) NULL,
@@ -3388,16 +3186,16 @@ IF OBJECT_ID(N'dbo.TblMainDeviceClaim', N'U') IS NULL CREATE TABLE [dbo].[TblMai
     [TakeoverRequestedBy] nvarchar(250) NULL,
     [TakeoverRequestedUtc] datetime NULL,
     [WorkersJson] nvarchar(max) NULL)
-IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'ClaimedUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [ClaimedUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'ClaimedUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [ClaimedUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'DeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [DeviceFingerprint] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [EditTime] time(7) NULL
-IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'Generation') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [Generation] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'Generation') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [Generation] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'HostMode') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [HostMode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'Id') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [Id] tinyint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LastBackupState') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LastBackupState] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LastBackupUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LastBackupUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LastHeartbeatUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LastHeartbeatUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LastBackupUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LastBackupUtc] datetime2(7) NULL
+IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LastHeartbeatUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LastHeartbeatUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LeaseUntilUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LeaseUntilUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LicenseKind') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LicenseKind] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'MachineName') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [MachineName] nvarchar(250) NULL
@@ -3433,6 +3231,7 @@ IF OBJECT_ID(N'dbo.TblManufacturingBatchContribution', N'U') IS NULL CREATE TABL
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [OutputLineID] bigint NULL DEFAULT 0,
+    [Quantity] decimal(18,3) NULL DEFAULT 0,
     [RawLineID] bigint NULL DEFAULT 0,
     [RecipeLineID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'ActualBaseQuantity') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [ActualBaseQuantity] decimal(18,3) NULL DEFAULT 0
@@ -3440,6 +3239,7 @@ IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'ActualCost') IS NULL A
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'OutputLineID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [OutputLineID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'Quantity') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [Quantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'RawLineID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [RawLineID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'RecipeLineID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [RecipeLineID] bigint NULL DEFAULT 0
 
@@ -3529,14 +3329,14 @@ IF OBJECT_ID(N'dbo.TblManufacturingOperationAudit', N'U') IS NULL CREATE TABLE [
     [BeforeSnapshot] nvarchar(250) NULL,
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [OccurredAt] datetime NULL,
+    [OccurredAt] datetime2(7) NULL,
     [Operation] nvarchar(16) NULL,
     [UserID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'AfterSnapshot') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [AfterSnapshot] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'BeforeSnapshot') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [BeforeSnapshot] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [FatoraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'OccurredAt') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [OccurredAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'OccurredAt') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [OccurredAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'Operation') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [Operation] nvarchar(16) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'UserID') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [UserID] bigint NULL DEFAULT 0
 
@@ -3546,9 +3346,9 @@ IF OBJECT_ID(N'dbo.TblManufacturingReviewOccurrence', N'U') IS NULL CREATE TABLE
     [CreatedAt] datetime2 NULL,
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [ReadAt] datetime NULL,
+    [ReadAt] datetime2(7) NULL,
     [ReasonCodes] nvarchar(250) NULL,
-    [RecipientDoneAt] datetime NULL,
+    [RecipientDoneAt] datetime2(7) NULL,
     [ReminderID] bigint NULL DEFAULT 0,
     [RequestedBy] nvarchar(250) NULL,
     [SourceRevision] nvarchar(250) NULL,
@@ -3556,9 +3356,9 @@ IF OBJECT_ID(N'dbo.TblManufacturingReviewOccurrence', N'U') IS NULL CREATE TABLE
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'CreatedAt') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [CreatedAt] datetime2 NULL
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [FatoraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'ReadAt') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [ReadAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'ReadAt') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [ReadAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'ReasonCodes') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [ReasonCodes] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'RecipientDoneAt') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [RecipientDoneAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'RecipientDoneAt') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [RecipientDoneAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'ReminderID') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [ReminderID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'RequestedBy') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [RequestedBy] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'SourceRevision') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [SourceRevision] nvarchar(250) NULL
@@ -3569,18 +3369,38 @@ IF OBJECT_ID(N'dbo.TblManufacturingSourceRevision', N'U') IS NULL CREATE TABLE [
     [RevisionID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ChildDocumentType] bigint NULL DEFAULT 0,
     [ChildFatoraID] bigint NULL DEFAULT 0,
+    [CreatedAt] datetime2(7) NULL,
+    [CreatedBy] bigint NULL DEFAULT 0,
+    [CreateKey] nvarchar(64) NULL,
     [LogicalOrderMovementID] bigint NULL DEFAULT 0,
     [ParentDocumentType] bigint NULL DEFAULT 0,
     [ParentFatoraID] bigint NULL DEFAULT 0,
+    [ParentSnapshot] nvarchar(max) NULL,
     [RootDocumentType] bigint NULL DEFAULT 0,
     [RootFatoraID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ChildDocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ChildDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ChildFatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ChildFatoraID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'CreatedAt') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [CreatedAt] datetime2(7) NULL
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'CreatedBy') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [CreatedBy] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'CreateKey') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [CreateKey] nvarchar(64) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'LogicalOrderMovementID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [LogicalOrderMovementID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ParentDocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ParentDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ParentFatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ParentFatoraID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ParentSnapshot') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ParentSnapshot] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'RootDocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [RootDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'RootFatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [RootFatoraID] bigint NULL DEFAULT 0
+
+--[TblManufacturingSourceRevisionRow]
+IF OBJECT_ID(N'dbo.TblManufacturingSourceRevisionRow', N'U') IS NULL CREATE TABLE [dbo].[TblManufacturingSourceRevisionRow] (
+    [RevisionRowID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ChildMovementID] bigint NULL DEFAULT 0,
+    [LogicalOrderMovementID] bigint NULL DEFAULT 0,
+    [ParentMovementID] bigint NULL DEFAULT 0,
+    [RevisionID] bigint NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevisionRow', N'ChildMovementID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevisionRow] ADD [ChildMovementID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevisionRow', N'LogicalOrderMovementID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevisionRow] ADD [LogicalOrderMovementID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevisionRow', N'ParentMovementID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevisionRow] ADD [ParentMovementID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevisionRow', N'RevisionID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevisionRow] ADD [RevisionID] bigint NULL DEFAULT 0
 
 --[TblMarbleAccrual]
 IF OBJECT_ID(N'dbo.TblMarbleAccrual', N'U') IS NULL CREATE TABLE [dbo].[TblMarbleAccrual] (
@@ -3625,16 +3445,20 @@ IF OBJECT_ID(N'dbo.TblMarbleCutWage', N'U') IS NULL CREATE TABLE [dbo].[TblMarbl
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [GroupID] bigint NULL DEFAULT 0,
     [ItemNisbaID] bigint NULL DEFAULT 0,
     [MaterialLineID] bigint NULL DEFAULT 0,
-    [NetMaterialCurrency] nvarchar(250) NULL,
+    [NetMaterialCurrency] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
     [TechnicianName] nvarchar(250) NULL,
     [TechnicianTreeID] bigint NULL DEFAULT 0,
-    [WageBase] nvarchar(250) NULL,
+    [WageBase] decimal(18,3) NULL DEFAULT 0,
     [WageCurrency] nvarchar(250) NULL,
     [WageKind] bigint NULL DEFAULT 0,
     [WageQuantity] decimal(18,3) NULL DEFAULT 0,
@@ -3644,16 +3468,20 @@ IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'DeleteDate') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [DeleteUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [DocumentType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [EditDate] date NULL
+IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [EditTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'EditUser') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'GroupID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [GroupID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'ItemNisbaID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [ItemNisbaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'MaterialLineID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [MaterialLineID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'NetMaterialCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [NetMaterialCurrency] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'NetMaterialCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [NetMaterialCurrency] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'TechnicianName') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [TechnicianName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'TechnicianTreeID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [TechnicianTreeID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'WageBase') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [WageBase] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'WageBase') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [WageBase] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'WageCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [WageCurrency] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'WageKind') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [WageKind] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'WageQuantity') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [WageQuantity] decimal(18,3) NULL DEFAULT 0
@@ -3665,7 +3493,7 @@ IF OBJECT_ID(N'dbo.TblMarbleDailyWage', N'U') IS NULL CREATE TABLE [dbo].[TblMar
     [AmountCurrency] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
-    [DayCount] bigint NULL DEFAULT 0,
+    [DayCount] int NULL DEFAULT 0,
     [DayRate] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [ExpenseTreeID] bigint NULL DEFAULT 0,
@@ -3684,7 +3512,7 @@ IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'AmountBase') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'AmountCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [AmountCurrency] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'CurrID') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [CurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'CurrSarf') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [CurrSarf] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'DayCount') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [DayCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'DayCount') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [DayCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'DayRate') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [DayRate] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'Del') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'ExpenseTreeID') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [ExpenseTreeID] bigint NULL DEFAULT 0
@@ -3715,12 +3543,12 @@ IF OBJECT_ID(N'dbo.TblMarbleGroup', N'U') IS NULL CREATE TABLE [dbo].[TblMarbleG
     [LengthCm] decimal(18,3) NULL DEFAULT 0,
     [MaterialLineID] bigint NULL DEFAULT 0,
     [ParcelReference] nvarchar(250) NULL,
-    [PieceCount] bigint NULL DEFAULT 0,
+    [PieceCount] int NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [SketchMarkup] nvarchar(250) NULL,
-    [SourceBarcodeID] nvarchar(250) NULL,
+    [SourceBarcodeID] bigint NULL DEFAULT 0,
     [ThicknessCm] nvarchar(250) NULL,
     [Version] nvarchar(250) NULL,
     [WidthCm] decimal(18,3) NULL DEFAULT 0)
@@ -3737,18 +3565,19 @@ IF COL_LENGTH(N'dbo.TblMarbleGroup', N'GroupID') IS NULL ALTER TABLE [dbo].[TblM
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'LengthCm') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [LengthCm] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'MaterialLineID') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [MaterialLineID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'ParcelReference') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [ParcelReference] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblMarbleGroup', N'PieceCount') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [PieceCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleGroup', N'PieceCount') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [PieceCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SketchMarkup') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SketchMarkup] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SourceBarcodeID') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SourceBarcodeID] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SourceBarcodeID') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SourceBarcodeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'ThicknessCm') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [ThicknessCm] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'Version') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [Version] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'WidthCm') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [WidthCm] decimal(18,3) NULL DEFAULT 0
 
 --[TblMarbleOperation]
 IF OBJECT_ID(N'dbo.TblMarbleOperation', N'U') IS NULL CREATE TABLE [dbo].[TblMarbleOperation] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Category] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
@@ -3759,12 +3588,14 @@ IF OBJECT_ID(N'dbo.TblMarbleOperation', N'U') IS NULL CREATE TABLE [dbo].[TblMar
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [FatoraHarakaID] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [GroupID] bigint NULL DEFAULT 0,
     [InvoiceLineID] bigint NULL DEFAULT 0,
+    [ItemNisbaID] bigint NULL DEFAULT 0,
     [ManualSalesQuantity] decimal(18,3) NULL DEFAULT 0,
     [ManualWageQuantity] decimal(18,3) NULL DEFAULT 0,
-    [NetServiceCurrency] nvarchar(250) NULL,
+    [NetServiceCurrency] decimal(18,3) NULL DEFAULT 0,
     [NewOperation] nvarchar(250) NULL,
     [OldOperation] nvarchar(250) NULL,
     [OperationID] bigint NULL DEFAULT 0,
@@ -3779,7 +3610,7 @@ IF OBJECT_ID(N'dbo.TblMarbleOperation', N'U') IS NULL CREATE TABLE [dbo].[TblMar
     [SketchMarkup] nvarchar(250) NULL,
     [TechnicianName] nvarchar(250) NULL,
     [TechnicianTreeID] bigint NULL DEFAULT 0,
-    [WageBase] nvarchar(250) NULL,
+    [WageBase] decimal(18,3) NULL DEFAULT 0,
     [WageCurrency] nvarchar(250) NULL,
     [WageKind] bigint NULL DEFAULT 0,
     [WageQuantity] decimal(18,3) NULL DEFAULT 0,
@@ -3795,12 +3626,14 @@ IF COL_LENGTH(N'dbo.TblMarbleOperation', N'Edges') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'EditUser') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleOperation', N'FatoraHarakaID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [FatoraHarakaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'GroupID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [GroupID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'InvoiceLineID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [InvoiceLineID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleOperation', N'ItemNisbaID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [ItemNisbaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'ManualSalesQuantity') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [ManualSalesQuantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'ManualWageQuantity') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [ManualWageQuantity] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleOperation', N'NetServiceCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [NetServiceCurrency] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMarbleOperation', N'NetServiceCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [NetServiceCurrency] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'NewOperation') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [NewOperation] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'OldOperation') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [OldOperation] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'OperationID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [OperationID] bigint NULL DEFAULT 0
@@ -3815,7 +3648,7 @@ IF COL_LENGTH(N'dbo.TblMarbleOperation', N'ServiceName') IS NULL ALTER TABLE [db
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'SketchMarkup') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [SketchMarkup] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'TechnicianName') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [TechnicianName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'TechnicianTreeID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [TechnicianTreeID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleOperation', N'WageBase') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [WageBase] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMarbleOperation', N'WageBase') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [WageBase] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'WageCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [WageCurrency] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'WageKind') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [WageKind] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'WageQuantity') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [WageQuantity] decimal(18,3) NULL DEFAULT 0
@@ -4018,7 +3851,7 @@ IF OBJECT_ID(N'dbo.TblMedicalNursingNote', N'U') IS NULL CREATE TABLE [dbo].[Tbl
     [BloodPressure] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [EnterNo] bigint NULL DEFAULT 0,
-    [NoteAt] datetime NULL,
+    [NoteAt] datetime2(7) NULL,
     [NoteText] nvarchar(max) NULL,
     [NurseUser] nvarchar(250) NULL,
     [Oxygen] nvarchar(250) NULL,
@@ -4032,7 +3865,7 @@ IF OBJECT_ID(N'dbo.TblMedicalNursingNote', N'U') IS NULL CREATE TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'BloodPressure') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [BloodPressure] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'Del') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'EnterNo') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [EnterNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'NoteAt') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [NoteAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'NoteAt') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [NoteAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'NoteText') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [NoteText] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'NurseUser') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [NurseUser] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'Oxygen') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [Oxygen] nvarchar(250) NULL
@@ -4048,7 +3881,7 @@ IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'Temperature') IS NULL ALTER TABLE 
 IF OBJECT_ID(N'dbo.TblMedicalPrescription', N'U') IS NULL CREATE TABLE [dbo].[TblMedicalPrescription] (
     [PrescriptionID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ChartGeneratedAt] datetime NULL,
-    [ChartVersion] nvarchar(250) NULL,
+    [ChartVersion] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
@@ -4066,7 +3899,7 @@ IF OBJECT_ID(N'dbo.TblMedicalPrescription', N'U') IS NULL CREATE TABLE [dbo].[Tb
     [SickNo] bigint NULL DEFAULT 0,
     [Status] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblMedicalPrescription', N'ChartGeneratedAt') IS NULL ALTER TABLE [dbo].[TblMedicalPrescription] ADD [ChartGeneratedAt] datetime NULL
-IF COL_LENGTH(N'dbo.TblMedicalPrescription', N'ChartVersion') IS NULL ALTER TABLE [dbo].[TblMedicalPrescription] ADD [ChartVersion] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMedicalPrescription', N'ChartVersion') IS NULL ALTER TABLE [dbo].[TblMedicalPrescription] ADD [ChartVersion] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalPrescription', N'Del') IS NULL ALTER TABLE [dbo].[TblMedicalPrescription] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalPrescription', N'DocNo') IS NULL ALTER TABLE [dbo].[TblMedicalPrescription] ADD [DocNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalPrescription', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMedicalPrescription] ADD [EditDate] date NULL
@@ -4229,20 +4062,21 @@ IF COL_LENGTH(N'dbo.TblMedicalSpecialtyModule', N'SortOrder') IS NULL ALTER TABL
 
 --[TblMedicalTextTemplate]
 IF OBJECT_ID(N'dbo.TblMedicalTextTemplate', N'U') IS NULL CREATE TABLE [dbo].[TblMedicalTextTemplate] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [IsDoctorTemplate] bit NULL DEFAULT 0,
     [IsFavorite] bit NULL DEFAULT 0,
     [LastUseDate] datetime NULL,
-    [UseCount] bit NULL DEFAULT 0)
+    [UseCount] int NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'EditUser') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'IsDoctorTemplate') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [IsDoctorTemplate] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'IsFavorite') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [IsFavorite] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'LastUseDate') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [LastUseDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'UseCount') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [UseCount] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'UseCount') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [UseCount] int NULL DEFAULT 0
 
 --[TblNisba]
 IF OBJECT_ID(N'dbo.TblNisba', N'U') IS NULL CREATE TABLE [dbo].[TblNisba] (
@@ -4255,6 +4089,7 @@ IF OBJECT_ID(N'dbo.TblNisba', N'U') IS NULL CREATE TABLE [dbo].[TblNisba] (
     [EditDate] date NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [EiadaNo] bigint NULL DEFAULT 0,
+    [EiadaTypeNo] bigint NULL DEFAULT 0,
     [ExamNo] bigint NULL DEFAULT 0,
     [PriceNo] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
@@ -4267,6 +4102,7 @@ IF COL_LENGTH(N'dbo.TblNisba', N'DocNo') IS NULL ALTER TABLE [dbo].[TblNisba] AD
 IF COL_LENGTH(N'dbo.TblNisba', N'EditDate') IS NULL ALTER TABLE [dbo].[TblNisba] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblNisba', N'EditUser') IS NULL ALTER TABLE [dbo].[TblNisba] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblNisba', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblNisba] ADD [EiadaNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblNisba', N'EiadaTypeNo') IS NULL ALTER TABLE [dbo].[TblNisba] ADD [EiadaTypeNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblNisba', N'ExamNo') IS NULL ALTER TABLE [dbo].[TblNisba] ADD [ExamNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblNisba', N'PriceNo') IS NULL ALTER TABLE [dbo].[TblNisba] ADD [PriceNo] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblNisba', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblNisba] ADD [SaveDate] date NULL
@@ -4373,7 +4209,7 @@ IF OBJECT_ID(N'dbo.TblPartyContact', N'U') IS NULL CREATE TABLE [dbo].[TblPartyC
     [Note] nvarchar(max) NULL,
     [PartyID] bigint NULL DEFAULT 0,
     [Phone] nvarchar(250) NULL,
-    [Preferred] nvarchar(250) NULL,
+    [Preferred] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -4390,7 +4226,7 @@ IF COL_LENGTH(N'dbo.TblPartyContact', N'EditUser') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblPartyContact', N'Note') IS NULL ALTER TABLE [dbo].[TblPartyContact] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblPartyContact', N'PartyID') IS NULL ALTER TABLE [dbo].[TblPartyContact] ADD [PartyID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPartyContact', N'Phone') IS NULL ALTER TABLE [dbo].[TblPartyContact] ADD [Phone] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblPartyContact', N'Preferred') IS NULL ALTER TABLE [dbo].[TblPartyContact] ADD [Preferred] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblPartyContact', N'Preferred') IS NULL ALTER TABLE [dbo].[TblPartyContact] ADD [Preferred] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPartyContact', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblPartyContact] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblPartyContact', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblPartyContact] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblPartyContact', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblPartyContact] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -4409,7 +4245,7 @@ IF OBJECT_ID(N'dbo.TblPartyLink', N'U') IS NULL CREATE TABLE [dbo].[TblPartyLink
     [EditUser] bigint NULL DEFAULT 0,
     [IsCurrent] bit NULL DEFAULT 0,
     [PartyID] bigint NULL DEFAULT 0,
-    [PartyType] bigint NULL DEFAULT 0,
+    [PartyType] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -4424,7 +4260,7 @@ IF COL_LENGTH(N'dbo.TblPartyLink', N'EditTime') IS NULL ALTER TABLE [dbo].[TblPa
 IF COL_LENGTH(N'dbo.TblPartyLink', N'EditUser') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPartyLink', N'IsCurrent') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [IsCurrent] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPartyLink', N'PartyID') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [PartyID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblPartyLink', N'PartyType') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [PartyType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPartyLink', N'PartyType') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [PartyType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPartyLink', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblPartyLink', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblPartyLink', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -4448,7 +4284,7 @@ IF OBJECT_ID(N'dbo.TblPatientClinicalForm', N'U') IS NULL CREATE TABLE [dbo].[Tb
     [SickNo] bigint NULL DEFAULT 0,
     [SignedDate] datetime NULL,
     [SignedTime] datetime NULL,
-    [SignedUser] nvarchar(250) NULL,
+    [SignedUser] decimal(18,3) NULL DEFAULT 0,
     [VersionNo] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblPatientClinicalForm', N'Del') IS NULL ALTER TABLE [dbo].[TblPatientClinicalForm] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPatientClinicalForm', N'EditDate') IS NULL ALTER TABLE [dbo].[TblPatientClinicalForm] ADD [EditDate] date NULL
@@ -4465,7 +4301,7 @@ IF COL_LENGTH(N'dbo.TblPatientClinicalForm', N'SaveUser') IS NULL ALTER TABLE [d
 IF COL_LENGTH(N'dbo.TblPatientClinicalForm', N'SickNo') IS NULL ALTER TABLE [dbo].[TblPatientClinicalForm] ADD [SickNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPatientClinicalForm', N'SignedDate') IS NULL ALTER TABLE [dbo].[TblPatientClinicalForm] ADD [SignedDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblPatientClinicalForm', N'SignedTime') IS NULL ALTER TABLE [dbo].[TblPatientClinicalForm] ADD [SignedTime] datetime NULL
-IF COL_LENGTH(N'dbo.TblPatientClinicalForm', N'SignedUser') IS NULL ALTER TABLE [dbo].[TblPatientClinicalForm] ADD [SignedUser] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblPatientClinicalForm', N'SignedUser') IS NULL ALTER TABLE [dbo].[TblPatientClinicalForm] ADD [SignedUser] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPatientClinicalForm', N'VersionNo') IS NULL ALTER TABLE [dbo].[TblPatientClinicalForm] ADD [VersionNo] nvarchar(250) NULL
 
 --[TblPatientClinicalFormApproval]
@@ -4538,14 +4374,22 @@ IF OBJECT_ID(N'dbo.TblPatientProblemList', N'U') IS NULL CREATE TABLE [dbo].[Tbl
     [CurrentTreatment] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [Notes] nvarchar(max) NULL,
+    [OnsetDate] datetime NULL,
     [ProblemName] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
     [Severity] varchar(20) NULL,
     [SickNo] bigint NULL DEFAULT 0,
     [Status] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'CurrentTreatment') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [CurrentTreatment] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'Del') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'Notes') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [Notes] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblPatientProblemList', N'OnsetDate') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [OnsetDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'ProblemName') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [ProblemName] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblPatientProblemList', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [SaveDate] date NULL
+IF COL_LENGTH(N'dbo.TblPatientProblemList', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblPatientProblemList', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'Severity') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [Severity] varchar(20) NULL
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'SickNo') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [SickNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'Status') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [Status] nvarchar(250) NULL
@@ -4561,11 +4405,11 @@ IF OBJECT_ID(N'dbo.TblPresDuration', N'U') IS NULL CREATE TABLE [dbo].[TblPresDu
     [Del] int NULL DEFAULT 0,
     [Duration] nvarchar(250) NULL,
     [DurationCode] nvarchar(250) NULL,
-    [DurationDays] bigint NULL DEFAULT 0)
+    [DurationDays] int NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblPresDuration', N'Del') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresDuration', N'Duration') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [Duration] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPresDuration', N'DurationCode') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [DurationCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblPresDuration', N'DurationDays') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [DurationDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPresDuration', N'DurationDays') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [DurationDays] int NULL DEFAULT 0
 
 --[TblPresFrquency]
 IF OBJECT_ID(N'dbo.TblPresFrquency', N'U') IS NULL CREATE TABLE [dbo].[TblPresFrquency] (
@@ -4589,8 +4433,10 @@ IF COL_LENGTH(N'dbo.TblPresFrquency', N'TimesPerDay') IS NULL ALTER TABLE [dbo].
 
 --[TblPresName]
 IF OBJECT_ID(N'dbo.TblPresName', N'U') IS NULL CREATE TABLE [dbo].[TblPresName] (
+    [Del] int NULL DEFAULT 0,
     [MedicationId] bigint NULL DEFAULT 0,
     [MedicationName] nvarchar(250) NULL)
+IF COL_LENGTH(N'dbo.TblPresName', N'Del') IS NULL ALTER TABLE [dbo].[TblPresName] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresName', N'MedicationId') IS NULL ALTER TABLE [dbo].[TblPresName] ADD [MedicationId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresName', N'MedicationName') IS NULL ALTER TABLE [dbo].[TblPresName] ADD [MedicationName] nvarchar(250) NULL
 
@@ -4614,7 +4460,7 @@ IF OBJECT_ID(N'dbo.TblPresVisit', N'U') IS NULL CREATE TABLE [dbo].[TblPresVisit
     [MedicationId] bigint NULL DEFAULT 0,
     [MedicationName] nvarchar(250) NULL,
     [PrescriptionID] bigint NULL DEFAULT 0,
-    [PresDurationDays] bigint NULL DEFAULT 0,
+    [PresDurationDays] int NULL DEFAULT 0,
     [PresFrequencyCode] nvarchar(250) NULL,
     [PresItemID] bigint NULL DEFAULT 0,
     [PresLineKey] uniqueidentifier NULL,
@@ -4635,7 +4481,7 @@ IF COL_LENGTH(N'dbo.TblPresVisit', N'Frquency') IS NULL ALTER TABLE [dbo].[TblPr
 IF COL_LENGTH(N'dbo.TblPresVisit', N'MedicationId') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [MedicationId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresVisit', N'MedicationName') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [MedicationName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PrescriptionID') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PrescriptionID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblPresVisit', N'PresDurationDays') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresDurationDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPresVisit', N'PresDurationDays') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresDurationDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PresFrequencyCode') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresFrequencyCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PresItemID') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PresLineKey') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresLineKey] uniqueidentifier NULL
@@ -4671,12 +4517,14 @@ IF COL_LENGTH(N'dbo.TblPrice', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblPrice]
 IF OBJECT_ID(N'dbo.TblPriceExam', N'U') IS NULL CREATE TABLE [dbo].[TblPriceExam] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ComNisba] nvarchar(250) NULL,
+    [ComNo] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [DocNisba] nvarchar(250) NULL,
     [EiadaNo] bigint NULL DEFAULT 0,
-    [ExamCount] bigint NULL DEFAULT 0,
+    [EiadaTypeNo] bigint NULL DEFAULT 0,
+    [ExamCount] int NULL DEFAULT 0,
     [ExamMelsavel] nvarchar(250) NULL,
     [ExamNo] bigint NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
@@ -4684,12 +4532,14 @@ IF OBJECT_ID(N'dbo.TblPriceExam', N'U') IS NULL CREATE TABLE [dbo].[TblPriceExam
     [PriceExamNo] decimal(18,3) NULL DEFAULT 0,
     [SickNisba] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblPriceExam', N'ComNisba') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ComNisba] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblPriceExam', N'ComNo') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ComNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPriceExam', N'Del') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPriceExam', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblPriceExam', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [DeleteUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPriceExam', N'DocNisba') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [DocNisba] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPriceExam', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [EiadaNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblPriceExam', N'ExamCount') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ExamCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPriceExam', N'EiadaTypeNo') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [EiadaTypeNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPriceExam', N'ExamCount') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ExamCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPriceExam', N'ExamMelsavel') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ExamMelsavel] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPriceExam', N'ExamNo') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ExamNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPriceExam', N'ItemID') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ItemID] bigint NULL DEFAULT 0
@@ -4766,7 +4616,7 @@ IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSet
     [defult_curr] nvarchar(250) NULL,
     [DefultUnity] int NULL DEFAULT 0,
     [DeskSlimmingEnabled] bit NULL DEFAULT 0,
-    [DesktopOfflineMaxDays] bigint NULL DEFAULT 0,
+    [DesktopOfflineMaxDays] int NULL DEFAULT 0,
     [DesktopOfflineMirrorPath] nvarchar(250) NULL,
     [DesktopOfflineOnLoss] nvarchar(250) NULL,
     [DocumentClassificationEnabled] bit NULL,
@@ -4774,10 +4624,10 @@ IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSet
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [ElkhsmMenHesabarhanBahz] bit NULL DEFAULT 0,
-    [EndSession] bigint NULL DEFAULT 0,
+    [EndSession] decimal(18,3) NULL DEFAULT 0,
     [EntajCostQema] decimal(18,3) NULL DEFAULT 0,
     [EnterFatoraGarmetra] int NULL DEFAULT 0,
-    [EnterProject] nvarchar(250) NULL,
+    [EnterProject] decimal(18,3) NULL DEFAULT 0,
     [EnterTreeCost] int NULL DEFAULT 0,
     [EventTime] decimal(18,3) NULL DEFAULT 0,
     [GroupTalabyaPrinter] bit NULL,
@@ -4791,14 +4641,14 @@ IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSet
     [HospitalPharmacySheetID] bigint NULL DEFAULT 0,
     [HospitalStructuredPrescription] bit NULL DEFAULT 0,
     [KeyDr] nvarchar(250) NULL,
-    [LabExternalBilling] nvarchar(250) NULL,
-    [LabExternalPostJournal] nvarchar(250) NULL,
-    [LabExternalPriceSource] decimal(18,3) NULL DEFAULT 0,
+    [LabExternalBilling] int NULL DEFAULT 0,
+    [LabExternalPostJournal] int NULL DEFAULT 0,
+    [LabExternalPriceSource] int NULL DEFAULT 0,
     [LabLabelPrinter] nvarchar(250) NULL,
-    [LabLabelsAtReception] nvarchar(250) NULL,
-    [LegacyOrderLinkUi] nvarchar(250) NULL,
+    [LabLabelsAtReception] int NULL DEFAULT 0,
+    [LegacyOrderLinkUi] int NULL DEFAULT 0,
     [ManufacturingEffectiveCorrection] bit NULL,
-    [MarbleCatalogVersion] nvarchar(250) NULL,
+    [MarbleCatalogVersion] decimal(18,3) NULL DEFAULT 0,
     [MarbleExpenseTreeID] bigint NULL DEFAULT 0,
     [MarbleJournalSheetID] bigint NULL DEFAULT 0,
     [MarbleSchemaReady] bit NULL DEFAULT 0,
@@ -4806,11 +4656,11 @@ IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSet
     [NewAfterSave] bit NULL DEFAULT 0,
     [OrderApprovalLimit] decimal(18,3) NULL DEFAULT 0,
     [OrderAutoPermit] bit NULL,
-    [OrderIssueInvoiceSheet] nvarchar(250) NULL,
+    [OrderIssueInvoiceSheet] int NULL DEFAULT 0,
     [OrderProductionCreditTree] decimal(18,3) NULL DEFAULT 0,
-    [OrderProductionSheet] nvarchar(250) NULL,
-    [OrderProductionValuation] nvarchar(250) NULL,
-    [OrderReceiptInvoiceSheet] nvarchar(250) NULL,
+    [OrderProductionSheet] int NULL DEFAULT 0,
+    [OrderProductionValuation] int NULL DEFAULT 0,
+    [OrderReceiptInvoiceSheet] int NULL DEFAULT 0,
     [PaperType] int NULL DEFAULT 0,
     [PrintAfterSave] int NULL DEFAULT 0,
     [PrintFatoraDirect] bit NULL DEFAULT 0,
@@ -4829,7 +4679,7 @@ IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSet
     [SendDiagnosticsToSila] bit NULL DEFAULT 0,
     [SendDiagnosticsToVelrato] bit NULL,
     [ServiceJobsEnabled] bit NULL DEFAULT 0,
-    [ServiceJobWaitSeconds] bigint NULL DEFAULT 0,
+    [ServiceJobWaitSeconds] int NULL DEFAULT 0,
     [SetMandobSarNisbaPay] bit NULL DEFAULT 0,
     [SetNisbaTreeByFatora] bit NULL DEFAULT 0,
     [ShowAlbaad] int NULL DEFAULT 0,
@@ -4837,7 +4687,7 @@ IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSet
     [ShowSadadForm] bit NULL DEFAULT 0,
     [ShowTreeAsTreeCost] bit NULL DEFAULT 0,
     [ShowUserShortCutButton] bit NULL DEFAULT 0,
-    [SilaClassicShell] nvarchar(250) NULL,
+    [SilaClassicShell] int NULL DEFAULT 0,
     [SkipCheackItemMelsavel] bit NULL DEFAULT 0,
     [SkipSetItemOrHesabMelsavel] bigint NULL DEFAULT 0,
     [SMSApiKey] nvarchar(250) NULL,
@@ -4921,7 +4771,7 @@ IF COL_LENGTH(N'dbo.TblProgSetting', N'DecimalsRate') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblProgSetting', N'defult_curr') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [defult_curr] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DefultUnity') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DefultUnity] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DeskSlimmingEnabled') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DeskSlimmingEnabled] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'DesktopOfflineMaxDays') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DesktopOfflineMaxDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'DesktopOfflineMaxDays') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DesktopOfflineMaxDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DesktopOfflineMirrorPath') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DesktopOfflineMirrorPath] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DesktopOfflineOnLoss') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DesktopOfflineOnLoss] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DocumentClassificationEnabled') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DocumentClassificationEnabled] bit NULL
@@ -4929,10 +4779,10 @@ IF COL_LENGTH(N'dbo.TblProgSetting', N'EditDate') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblProgSetting', N'EditTime') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'EditUser') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ElkhsmMenHesabarhanBahz') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ElkhsmMenHesabarhanBahz] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'EndSession') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EndSession] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'EndSession') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EndSession] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'EntajCostQema') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EntajCostQema] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'EnterFatoraGarmetra') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EnterFatoraGarmetra] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'EnterProject') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EnterProject] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'EnterProject') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EnterProject] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'EnterTreeCost') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EnterTreeCost] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'EventTime') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [EventTime] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'GroupTalabyaPrinter') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [GroupTalabyaPrinter] bit NULL
@@ -4946,14 +4796,14 @@ IF COL_LENGTH(N'dbo.TblProgSetting', N'HospitalMedicationOverdueMinutes') IS NUL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'HospitalPharmacySheetID') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [HospitalPharmacySheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'HospitalStructuredPrescription') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [HospitalStructuredPrescription] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'KeyDr') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [KeyDr] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'LabExternalBilling') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabExternalBilling] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'LabExternalPostJournal') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabExternalPostJournal] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'LabExternalPriceSource') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabExternalPriceSource] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'LabExternalBilling') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabExternalBilling] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'LabExternalPostJournal') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabExternalPostJournal] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'LabExternalPriceSource') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabExternalPriceSource] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'LabLabelPrinter') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabLabelPrinter] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'LabLabelsAtReception') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabLabelsAtReception] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'LegacyOrderLinkUi') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LegacyOrderLinkUi] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'LabLabelsAtReception') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabLabelsAtReception] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'LegacyOrderLinkUi') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LegacyOrderLinkUi] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ManufacturingEffectiveCorrection') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ManufacturingEffectiveCorrection] bit NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'MarbleCatalogVersion') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [MarbleCatalogVersion] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'MarbleCatalogVersion') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [MarbleCatalogVersion] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'MarbleExpenseTreeID') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [MarbleExpenseTreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'MarbleJournalSheetID') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [MarbleJournalSheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'MarbleSchemaReady') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [MarbleSchemaReady] bit NULL DEFAULT 0
@@ -4961,11 +4811,11 @@ IF COL_LENGTH(N'dbo.TblProgSetting', N'MezanCode') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblProgSetting', N'NewAfterSave') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [NewAfterSave] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderApprovalLimit') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderApprovalLimit] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderAutoPermit') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderAutoPermit] bit NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderIssueInvoiceSheet') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderIssueInvoiceSheet] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderIssueInvoiceSheet') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderIssueInvoiceSheet] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderProductionCreditTree') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderProductionCreditTree] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderProductionSheet') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderProductionSheet] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderProductionValuation') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderProductionValuation] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderReceiptInvoiceSheet') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderReceiptInvoiceSheet] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderProductionSheet') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderProductionSheet] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderProductionValuation') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderProductionValuation] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderReceiptInvoiceSheet') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderReceiptInvoiceSheet] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'PaperType') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [PaperType] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'PrintAfterSave') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [PrintAfterSave] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'PrintFatoraDirect') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [PrintFatoraDirect] bit NULL DEFAULT 0
@@ -4984,7 +4834,7 @@ IF COL_LENGTH(N'dbo.TblProgSetting', N'SearchWithOutEnter') IS NULL ALTER TABLE 
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SendDiagnosticsToSila') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SendDiagnosticsToSila] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SendDiagnosticsToVelrato') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SendDiagnosticsToVelrato] bit NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ServiceJobsEnabled') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ServiceJobsEnabled] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'ServiceJobWaitSeconds') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ServiceJobWaitSeconds] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'ServiceJobWaitSeconds') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ServiceJobWaitSeconds] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SetMandobSarNisbaPay') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SetMandobSarNisbaPay] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SetNisbaTreeByFatora') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SetNisbaTreeByFatora] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ShowAlbaad') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ShowAlbaad] int NULL DEFAULT 0
@@ -4992,7 +4842,7 @@ IF COL_LENGTH(N'dbo.TblProgSetting', N'ShowMaxUnityKmia') IS NULL ALTER TABLE [d
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ShowSadadForm') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ShowSadadForm] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ShowTreeAsTreeCost') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ShowTreeAsTreeCost] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ShowUserShortCutButton') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ShowUserShortCutButton] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'SilaClassicShell') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SilaClassicShell] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProgSetting', N'SilaClassicShell') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SilaClassicShell] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SkipCheackItemMelsavel') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SkipCheackItemMelsavel] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SkipSetItemOrHesabMelsavel') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SkipSetItemOrHesabMelsavel] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SMSApiKey') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SMSApiKey] nvarchar(250) NULL
@@ -5053,6 +4903,7 @@ IF OBJECT_ID(N'dbo.TblProject', N'U') IS NULL CREATE TABLE [dbo].[TblProject] (
     [EditUser] bigint NULL DEFAULT 0,
     [EstimatedCost] decimal(18,3) NULL DEFAULT 0,
     [HideProject] bit NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
     [ProjectDetails] nvarchar(max) NULL,
     [ProjectName] nvarchar(250) NULL,
     [ProjectNo] bigint NULL DEFAULT 0,
@@ -5077,6 +4928,7 @@ IF COL_LENGTH(N'dbo.TblProject', N'EditTime') IS NULL ALTER TABLE [dbo].[TblProj
 IF COL_LENGTH(N'dbo.TblProject', N'EditUser') IS NULL ALTER TABLE [dbo].[TblProject] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProject', N'EstimatedCost') IS NULL ALTER TABLE [dbo].[TblProject] ADD [EstimatedCost] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProject', N'HideProject') IS NULL ALTER TABLE [dbo].[TblProject] ADD [HideProject] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProject', N'Name') IS NULL ALTER TABLE [dbo].[TblProject] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProject', N'ProjectDetails') IS NULL ALTER TABLE [dbo].[TblProject] ADD [ProjectDetails] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblProject', N'ProjectName') IS NULL ALTER TABLE [dbo].[TblProject] ADD [ProjectName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProject', N'ProjectNo') IS NULL ALTER TABLE [dbo].[TblProject] ADD [ProjectNo] bigint NULL DEFAULT 0
@@ -5097,9 +4949,10 @@ IF OBJECT_ID(N'dbo.TblProjectItem', N'U') IS NULL CREATE TABLE [dbo].[TblProject
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [HideItem] bit NULL DEFAULT 0,
+    [ItemCount] int NULL DEFAULT 0,
     [ItemName] nvarchar(max) NULL,
-    [ItemNo] bigint NULL DEFAULT 0,
-    [LastAlertThreshold] nvarchar(250) NULL,
+    [ItemNo] nvarchar(250) NULL,
+    [LastAlertThreshold] decimal(18,3) NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [PlannedCost] decimal(18,3) NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
@@ -5115,9 +4968,10 @@ IF COL_LENGTH(N'dbo.TblProjectItem', N'EditDate') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblProjectItem', N'EditTime') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblProjectItem', N'EditUser') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProjectItem', N'HideItem') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [HideItem] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProjectItem', N'ItemCount') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [ItemCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProjectItem', N'ItemName') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [ItemName] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblProjectItem', N'ItemNo') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [ItemNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProjectItem', N'LastAlertThreshold') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [LastAlertThreshold] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProjectItem', N'ItemNo') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [ItemNo] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblProjectItem', N'LastAlertThreshold') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [LastAlertThreshold] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProjectItem', N'Note') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblProjectItem', N'PlannedCost') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [PlannedCost] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProjectItem', N'ProjectID') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [ProjectID] bigint NULL DEFAULT 0
@@ -5129,13 +4983,13 @@ IF COL_LENGTH(N'dbo.TblProjectItem', N'SortOrder') IS NULL ALTER TABLE [dbo].[Tb
 --[TblPurchaseVariance]
 IF OBJECT_ID(N'dbo.TblPurchaseVariance', N'U') IS NULL CREATE TABLE [dbo].[TblPurchaseVariance] (
     [VarianceID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AcceptedAt] datetime NULL,
+    [AcceptedAt] datetime2(7) NULL,
     [AcceptedBy] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
-    [Difference] nvarchar(250) NULL,
+    [Difference] decimal(18,3) NULL DEFAULT 0,
     [DifferencePercent] decimal(18,3) NULL DEFAULT 0,
     [InvoiceDocType] bigint NULL DEFAULT 0,
     [InvoicedPrice] decimal(18,3) NULL DEFAULT 0,
@@ -5156,13 +5010,13 @@ IF OBJECT_ID(N'dbo.TblPurchaseVariance', N'U') IS NULL CREATE TABLE [dbo].[TblPu
     [TolerancePercent] decimal(18,3) NULL DEFAULT 0,
     [VarianceKind] bigint NULL DEFAULT 0,
     [WithinTolerance] decimal(18,3) NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'AcceptedAt') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [AcceptedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'AcceptedAt') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [AcceptedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'AcceptedBy') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [AcceptedBy] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'Del') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [DeleteUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'Difference') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [Difference] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'Difference') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [Difference] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'DifferencePercent') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [DifferencePercent] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'InvoiceDocType') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [InvoiceDocType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'InvoicedPrice') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [InvoicedPrice] decimal(18,3) NULL DEFAULT 0
@@ -5187,6 +5041,7 @@ IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'WithinTolerance') IS NULL ALTER TABL
 --[TblQaid]
 IF OBJECT_ID(N'dbo.TblQaid', N'U') IS NULL CREATE TABLE [dbo].[TblQaid] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Amount] decimal(18,3) NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [Curr] nvarchar(250) NULL,
     [CurrCost] decimal(18,3) NULL DEFAULT 0,
@@ -5204,6 +5059,7 @@ IF OBJECT_ID(N'dbo.TblQaid', N'U') IS NULL CREATE TABLE [dbo].[TblQaid] (
     [EnterNo] bigint NULL DEFAULT 0,
     [GarmetraAmalHarakaType] bigint NULL DEFAULT 0,
     [GarmetraAmalID] bigint NULL DEFAULT 0,
+    [LineCount] bigint NULL DEFAULT 0,
     [LineDate] datetime NULL,
     [ma] decimal(18,3) NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
@@ -5217,6 +5073,7 @@ IF OBJECT_ID(N'dbo.TblQaid', N'U') IS NULL CREATE TABLE [dbo].[TblQaid] (
     [SilaLineOrder] bigint NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblQaid', N'Amount') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [Amount] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'BranchID') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'Curr') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [Curr] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblQaid', N'CurrCost') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [CurrCost] decimal(18,3) NULL DEFAULT 0
@@ -5234,6 +5091,7 @@ IF COL_LENGTH(N'dbo.TblQaid', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblQaid] AD
 IF COL_LENGTH(N'dbo.TblQaid', N'EnterNo') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [EnterNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'GarmetraAmalHarakaType') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [GarmetraAmalHarakaType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'GarmetraAmalID') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [GarmetraAmalID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblQaid', N'LineCount') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [LineCount] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'LineDate') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [LineDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblQaid', N'ma') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [ma] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'Note') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [Note] nvarchar(max) NULL
@@ -5265,13 +5123,14 @@ IF OBJECT_ID(N'dbo.TblQaidNo', N'U') IS NULL CREATE TABLE [dbo].[TblQaidNo] (
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
     [IsQaidFirst] bit NULL DEFAULT 0,
     [IsQaidLast] bigint NULL DEFAULT 0,
     [KeyId] bigint NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
     [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidDate] datetime NULL,
-    [QaidDon] bigint NULL DEFAULT 0,
+    [QaidDon] decimal(18,3) NULL DEFAULT 0,
     [QaidNote] nvarchar(max) NULL,
     [QaidSheetID] bigint NULL DEFAULT 0,
     [ReminderDate] datetime NULL,
@@ -5297,13 +5156,14 @@ IF COL_LENGTH(N'dbo.TblQaidNo', N'DocumentWait') IS NULL ALTER TABLE [dbo].[TblQ
 IF COL_LENGTH(N'dbo.TblQaidNo', N'EditDate') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'EditTime') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'EditUser') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblQaidNo', N'Family') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [Family] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'IsQaidFirst') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [IsQaidFirst] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'IsQaidLast') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [IsQaidLast] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'KeyId') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [KeyId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'ProjectID') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [ProjectID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'ProjectItemID') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [ProjectItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'QaidDate') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [QaidDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblQaidNo', N'QaidDon') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [QaidDon] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblQaidNo', N'QaidDon') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [QaidDon] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'QaidNote') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [QaidNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'QaidSheetID') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [QaidSheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'ReminderDate') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [ReminderDate] datetime NULL
@@ -5324,15 +5184,15 @@ IF OBJECT_ID(N'dbo.TblReminder', N'U') IS NULL CREATE TABLE [dbo].[TblReminder] 
     [ChStoreOrders] bit NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [EventAt] datetime NULL,
-    [FireAt] datetime NULL,
+    [FireAt] datetime2(7) NULL,
     [GroupNo] bigint NULL DEFAULT 0,
-    [LeadMinutes] bigint NULL DEFAULT 0,
-    [RecipientDoneAt] datetime NULL,
-    [RecipientReadAt] datetime NULL,
+    [LeadMinutes] int NULL DEFAULT 0,
+    [RecipientDoneAt] datetime2(7) NULL,
+    [RecipientReadAt] datetime2(7) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
-    [SnoozeUntil] nvarchar(250) NULL,
+    [SnoozeUntil] datetime NULL,
     [SourceID] bigint NULL DEFAULT 0,
     [SourceKind] nvarchar(50) NULL,
     [SourceSheetID] bigint NULL DEFAULT 0,
@@ -5345,15 +5205,15 @@ IF COL_LENGTH(N'dbo.TblReminder', N'AlertText') IS NULL ALTER TABLE [dbo].[TblRe
 IF COL_LENGTH(N'dbo.TblReminder', N'ChStoreOrders') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [ChStoreOrders] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblReminder', N'Del') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblReminder', N'EventAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [EventAt] datetime NULL
-IF COL_LENGTH(N'dbo.TblReminder', N'FireAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [FireAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblReminder', N'FireAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [FireAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'GroupNo') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [GroupNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblReminder', N'LeadMinutes') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [LeadMinutes] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblReminder', N'RecipientDoneAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [RecipientDoneAt] datetime NULL
-IF COL_LENGTH(N'dbo.TblReminder', N'RecipientReadAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [RecipientReadAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblReminder', N'LeadMinutes') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [LeadMinutes] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblReminder', N'RecipientDoneAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [RecipientDoneAt] datetime2(7) NULL
+IF COL_LENGTH(N'dbo.TblReminder', N'RecipientReadAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [RecipientReadAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SaveUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblReminder', N'SnoozeUntil') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SnoozeUntil] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblReminder', N'SnoozeUntil') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SnoozeUntil] datetime NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'SourceID') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SourceID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblReminder', N'SourceKind') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SourceKind] nvarchar(50) NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'SourceSheetID') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SourceSheetID] bigint NULL DEFAULT 0
@@ -5391,7 +5251,7 @@ IF OBJECT_ID(N'dbo.TblRfqQuote', N'U') IS NULL CREATE TABLE [dbo].[TblRfqQuote] 
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [ID] bigint NULL DEFAULT 0,
-    [LeadDays] bigint NULL DEFAULT 0,
+    [LeadDays] int NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [PaymentTerms] nvarchar(250) NULL,
     [RfqDocType] bigint NULL DEFAULT 0,
@@ -5408,7 +5268,7 @@ IF COL_LENGTH(N'dbo.TblRfqQuote', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblR
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [DeleteUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'ID') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [ID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblRfqQuote', N'LeadDays') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [LeadDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblRfqQuote', N'LeadDays') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [LeadDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'Note') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'PaymentTerms') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [PaymentTerms] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'RfqDocType') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [RfqDocType] bigint NULL DEFAULT 0
@@ -5525,7 +5385,8 @@ IF OBJECT_ID(N'dbo.TblScanner', N'U') IS NULL CREATE TABLE [dbo].[TblScanner] (
     [MedicalServiceID] uniqueidentifier NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
-    [SaveUser] bigint NULL DEFAULT 0)
+    [SaveUser] bigint NULL DEFAULT 0,
+    [ScanType] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblScanner', N'Del') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblScanner', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblScanner', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [DeleteTime] time(7) NULL
@@ -5541,6 +5402,7 @@ IF COL_LENGTH(N'dbo.TblScanner', N'MedicalServiceID') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblScanner', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblScanner', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblScanner', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [SaveUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblScanner', N'ScanType') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [ScanType] bigint NULL DEFAULT 0
 
 --[TblSerialNumber]
 IF OBJECT_ID(N'dbo.TblSerialNumber', N'U') IS NULL CREATE TABLE [dbo].[TblSerialNumber] (
@@ -5548,60 +5410,92 @@ IF OBJECT_ID(N'dbo.TblSerialNumber', N'U') IS NULL CREATE TABLE [dbo].[TblSerial
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [ItemIDNumber] bigint NULL DEFAULT 0,
-    [SerialItemID] nvarchar(250) NULL,
-    [SerialKmiaPay] nvarchar(250) NULL,
-    [SerialKmiaShra] nvarchar(250) NULL,
+    [SerialItemID] bigint NULL DEFAULT 0,
+    [SerialKmiaPay] decimal(18,3) NULL DEFAULT 0,
+    [SerialKmiaShra] decimal(18,3) NULL DEFAULT 0,
     [SerialNumber] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'ItemIDNumber') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [ItemIDNumber] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialItemID') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialItemID] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialKmiaPay') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialKmiaPay] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialKmiaShra') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialKmiaShra] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialItemID') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialItemID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialKmiaPay') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialKmiaPay] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialKmiaShra') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialKmiaShra] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialNumber') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialNumber] nvarchar(250) NULL
 
 --[TblSheet]
 IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [SheetID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AllowFatoraItemGroupSheet] bit NULL DEFAULT 0,
-    [BillingPolicy] nvarchar(250) NULL,
+    [BillingPolicy] decimal(18,3) NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CardKhazenaID] bigint NULL DEFAULT 0,
+    [ChEsalSarfDriver] bit NULL DEFAULT 0,
+    [ChFatoraBarcode] bit NULL DEFAULT 0,
+    [ChFatoraLiveEnter] bit NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
+    [DocumentSing] nvarchar(250) NULL,
     [DocumentType] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [EsalCurrID] bigint NULL DEFAULT 0,
+    [EsalHajezCurrID] bigint NULL DEFAULT 0,
+    [EsalHajezPrintCopy] decimal(18,3) NULL DEFAULT 0,
+    [EsalHajezTreeCostID] bigint NULL DEFAULT 0,
+    [EsalHajezTreeID_da] bigint NULL DEFAULT 0,
+    [EsalHajezTreeID_da2] bigint NULL DEFAULT 0,
+    [EsalHajezTreeID_ma] bigint NULL DEFAULT 0,
+    [EsalHajezTreeID_ma2] bigint NULL DEFAULT 0,
+    [EsalTreeCostID_da] bigint NULL DEFAULT 0,
+    [EsalTreeCostID_ma] bigint NULL DEFAULT 0,
     [EsalTreeID_da] bigint NULL DEFAULT 0,
     [EsalTreeID_da2] bigint NULL DEFAULT 0,
     [EsalTreeID_ma] bigint NULL DEFAULT 0,
     [EsalTreeID_ma2] bigint NULL DEFAULT 0,
-    [Fatora_Hajez] nvarchar(250) NULL,
-    [Fatora_Hotel] nvarchar(250) NULL,
-    [Fatora_Masrof] nvarchar(250) NULL,
-    [Fatora_Resturant] nvarchar(250) NULL,
+    [Fatora_DeviceFix] bit NULL DEFAULT 0,
+    [Fatora_Hajez] decimal(18,3) NULL DEFAULT 0,
+    [Fatora_Hotel] decimal(18,3) NULL DEFAULT 0,
+    [Fatora_Masrof] decimal(18,3) NULL DEFAULT 0,
+    [Fatora_POS] bit NULL DEFAULT 0,
+    [Fatora_Resturant] decimal(18,3) NULL DEFAULT 0,
+    [FatoraAddSarNisba] decimal(18,3) NULL DEFAULT 0,
+    [FatoraBottomNote] nvarchar(max) NULL,
     [FatoraCurrID] bigint NULL DEFAULT 0,
     [FatoraEntajStoreID] bigint NULL DEFAULT 0,
-    [FatoraSarType] bigint NULL DEFAULT 0,
+    [FatoraMandobSarNisba] decimal(18,3) NULL DEFAULT 0,
+    [FatoraNaqdyAjel] nvarchar(250) NULL,
+    [FatoraSarType] nvarchar(250) NULL,
     [FatoraStoreID] bigint NULL DEFAULT 0,
     [FatoraTreeCostID] bigint NULL DEFAULT 0,
+    [FatoraTreeID_Mandob] bigint NULL DEFAULT 0,
+    [HideFatoraDetails] bit NULL DEFAULT 0,
     [ID] bigint NULL DEFAULT 0,
     [IsMainBranch] bit NULL DEFAULT 0,
+    [IsQaidFirst] bit NULL DEFAULT 0,
     [KhazenaID] bigint NULL DEFAULT 0,
+    [KmiaPay] decimal(18,3) NULL DEFAULT 0,
+    [KmiaShra] decimal(18,3) NULL DEFAULT 0,
     [LoanTo] nvarchar(250) NULL,
-    [LoanUtc] datetime NULL,
+    [LoanUtc] datetime2(7) NULL,
+    [Name] nvarchar(250) NULL,
+    [NewAfterSave] bit NULL DEFAULT 0,
     [NextNumber] bigint NULL DEFAULT 0,
     [NumberPadding] nvarchar(250) NULL,
     [NumberPrefix] nvarchar(250) NULL,
     [NumberYear] int NULL DEFAULT 0,
-    [NumberYearly] nvarchar(250) NULL,
+    [NumberYearly] decimal(18,3) NULL DEFAULT 0,
     [OpeningBank] decimal(18,3) NULL DEFAULT 0,
     [OpeningCash] decimal(18,3) NULL DEFAULT 0,
-    [OrderWorkflow] nvarchar(250) NULL,
+    [OrderWorkflow] decimal(18,3) NULL DEFAULT 0,
     [Padding] nvarchar(250) NULL,
+    [PaperType] nvarchar(250) NULL,
+    [Prefix] nvarchar(250) NULL,
+    [PrintAfterSave] bit NULL DEFAULT 0,
+    [PrintFatoraDirect] bit NULL DEFAULT 0,
+    [PrintFatoraTaslem] decimal(18,3) NULL DEFAULT 0,
+    [QaidBottomNote] nvarchar(max) NULL,
     [QaidCurrID] bigint NULL DEFAULT 0,
     [QaidDocumentSing] nvarchar(250) NULL,
     [QaidSheetID] bigint NULL DEFAULT 0,
@@ -5610,69 +5504,115 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [SheetName] nvarchar(max) NULL,
+    [SheetOrderWorkflow] bit NULL DEFAULT 0,
     [ShiftID] bigint NULL DEFAULT 0,
     [ShowAlbaad] bit NULL DEFAULT 0,
+    [ShowMaxUnityKmia] bit NULL DEFAULT 0,
+    [ShowSadadForm] bit NULL DEFAULT 0,
+    [SkipCheackItemMelsavel] bit NULL DEFAULT 0,
     [SkipSetItemOrHesabMelsavel] bigint NULL DEFAULT 0,
+    [StopAutoSelectUnity] bit NULL DEFAULT 0,
     [StopFatoraCostSale] bit NULL DEFAULT 0,
     [StopFatoraHaraka] bit NULL DEFAULT 0,
     [StopFatoraQaid] bigint NULL DEFAULT 0,
+    [StopUserHistory] bit NULL DEFAULT 0,
     [TblNoName] nvarchar(250) NULL,
     [TreeID_AjezFaiedStore] bigint NULL DEFAULT 0,
     [TreeID_AlKhasmAlMasmoh] bigint NULL DEFAULT 0,
     [TreeID_AlKhasmAlMoktasab] bigint NULL DEFAULT 0,
     [TreeID_AlKhasmAlMoktasab1] bigint NULL DEFAULT 0,
+    [TreeID_BaladyNisba] bigint NULL DEFAULT 0,
     [TreeID_CostSale] bigint NULL DEFAULT 0,
+    [TreeID_Customer] bigint NULL DEFAULT 0,
+    [TreeID_Customer2] bigint NULL DEFAULT 0,
+    [TreeID_DriverNisba] bigint NULL DEFAULT 0,
     [TreeID_FatoraTree] bigint NULL DEFAULT 0,
     [TreeID_FatoraTree2] bigint NULL DEFAULT 0,
+    [TreeID_FatoraTreeMasrof] bigint NULL DEFAULT 0,
     [TreeID_MandobMasrof] bigint NULL DEFAULT 0,
     [TreeID_MardodPay] bigint NULL DEFAULT 0,
     [TreeID_MardodShra] bigint NULL DEFAULT 0,
+    [TreeID_NaqabaNisba] bigint NULL DEFAULT 0,
     [TreeID_Supplier] bigint NULL DEFAULT 0,
+    [TreeID_Supplier2] bigint NULL DEFAULT 0,
     [TreeID_TotalPay] bigint NULL DEFAULT 0,
     [TreeID_TotalShra] bigint NULL DEFAULT 0,
     [UserName] nvarchar(250) NULL,
     [UserNo] bigint NULL DEFAULT 0,
+    [WelvezoHajezType] nvarchar(250) NULL,
     [Yearly] nvarchar(250) NULL,
     [YearNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblSheet', N'AllowFatoraItemGroupSheet') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [AllowFatoraItemGroupSheet] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'BillingPolicy') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [BillingPolicy] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'BillingPolicy') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [BillingPolicy] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'BranchID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'CardKhazenaID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [CardKhazenaID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'ChEsalSarfDriver') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ChEsalSarfDriver] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'ChFatoraBarcode') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ChFatoraBarcode] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'ChFatoraLiveEnter') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ChFatoraLiveEnter] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'Del') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [DeleteUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'DocumentSing') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [DocumentSing] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'EditDate') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'EditTime') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'EditUser') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'EsalCurrID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalCurrID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'EsalHajezCurrID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalHajezCurrID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'EsalHajezPrintCopy') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalHajezPrintCopy] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'EsalHajezTreeCostID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalHajezTreeCostID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'EsalHajezTreeID_da') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalHajezTreeID_da] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'EsalHajezTreeID_da2') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalHajezTreeID_da2] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'EsalHajezTreeID_ma') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalHajezTreeID_ma] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'EsalHajezTreeID_ma2') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalHajezTreeID_ma2] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'EsalTreeCostID_da') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalTreeCostID_da] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'EsalTreeCostID_ma') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalTreeCostID_ma] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'EsalTreeID_da') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalTreeID_da] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'EsalTreeID_da2') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalTreeID_da2] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'EsalTreeID_ma') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalTreeID_ma] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'EsalTreeID_ma2') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [EsalTreeID_ma2] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'Fatora_Hajez') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Fatora_Hajez] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSheet', N'Fatora_Hotel') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Fatora_Hotel] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSheet', N'Fatora_Masrof') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Fatora_Masrof] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSheet', N'Fatora_Resturant') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Fatora_Resturant] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'Fatora_DeviceFix') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Fatora_DeviceFix] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'Fatora_Hajez') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Fatora_Hajez] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'Fatora_Hotel') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Fatora_Hotel] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'Fatora_Masrof') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Fatora_Masrof] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'Fatora_POS') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Fatora_POS] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'Fatora_Resturant') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Fatora_Resturant] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'FatoraAddSarNisba') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraAddSarNisba] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'FatoraBottomNote') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraBottomNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraCurrID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraCurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraEntajStoreID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraEntajStoreID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'FatoraSarType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraSarType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'FatoraMandobSarNisba') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraMandobSarNisba] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'FatoraNaqdyAjel') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraNaqdyAjel] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'FatoraSarType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraSarType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraStoreID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraStoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraTreeCostID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraTreeCostID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'FatoraTreeID_Mandob') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraTreeID_Mandob] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'HideFatoraDetails') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [HideFatoraDetails] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'ID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'IsMainBranch') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [IsMainBranch] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'IsQaidFirst') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [IsQaidFirst] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'KhazenaID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [KhazenaID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'KmiaPay') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [KmiaPay] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'KmiaShra') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [KmiaShra] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'LoanTo') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [LoanTo] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSheet', N'LoanUtc') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [LoanUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'LoanUtc') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [LoanUtc] datetime2(7) NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'Name') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Name] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'NewAfterSave') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NewAfterSave] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'NextNumber') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NextNumber] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'NumberPadding') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberPadding] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'NumberPrefix') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberPrefix] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'NumberYear') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberYear] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'NumberYearly') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberYearly] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'NumberYearly') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberYearly] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'OpeningBank') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OpeningBank] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'OpeningCash') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OpeningCash] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'OrderWorkflow') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OrderWorkflow] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'OrderWorkflow') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OrderWorkflow] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'Padding') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Padding] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'PaperType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PaperType] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'Prefix') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Prefix] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'PrintAfterSave') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintAfterSave] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'PrintFatoraDirect') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintFatoraDirect] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'PrintFatoraTaslem') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintFatoraTaslem] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'QaidBottomNote') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [QaidBottomNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'QaidCurrID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [QaidCurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'QaidDocumentSing') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [QaidDocumentSing] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'QaidSheetID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [QaidSheetID] bigint NULL DEFAULT 0
@@ -5681,35 +5621,51 @@ IF COL_LENGTH(N'dbo.TblSheet', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblSheet]
 IF COL_LENGTH(N'dbo.TblSheet', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'SheetName') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [SheetName] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'SheetOrderWorkflow') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [SheetOrderWorkflow] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'ShiftID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShiftID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'ShowAlbaad') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShowAlbaad] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'ShowMaxUnityKmia') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShowMaxUnityKmia] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'ShowSadadForm') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShowSadadForm] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'SkipCheackItemMelsavel') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [SkipCheackItemMelsavel] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'SkipSetItemOrHesabMelsavel') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [SkipSetItemOrHesabMelsavel] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'StopAutoSelectUnity') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [StopAutoSelectUnity] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'StopFatoraCostSale') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [StopFatoraCostSale] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'StopFatoraHaraka') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [StopFatoraHaraka] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'StopFatoraQaid') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [StopFatoraQaid] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'StopUserHistory') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [StopUserHistory] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TblNoName') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TblNoName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_AjezFaiedStore') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_AjezFaiedStore] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_AlKhasmAlMasmoh') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_AlKhasmAlMasmoh] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_AlKhasmAlMoktasab') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_AlKhasmAlMoktasab] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_AlKhasmAlMoktasab1') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_AlKhasmAlMoktasab1] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_BaladyNisba') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_BaladyNisba] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_CostSale') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_CostSale] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_Customer') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_Customer] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_Customer2') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_Customer2] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_DriverNisba') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_DriverNisba] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_FatoraTree') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_FatoraTree] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_FatoraTree2') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_FatoraTree2] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_FatoraTreeMasrof') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_FatoraTreeMasrof] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_MandobMasrof') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_MandobMasrof] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_MardodPay') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_MardodPay] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_MardodShra') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_MardodShra] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_NaqabaNisba') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_NaqabaNisba] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_Supplier') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_Supplier] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_Supplier2') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_Supplier2] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_TotalPay') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_TotalPay] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_TotalShra') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_TotalShra] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'UserName') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [UserName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'UserNo') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [UserNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'WelvezoHajezType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [WelvezoHajezType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'Yearly') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Yearly] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'YearNo') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [YearNo] bigint NULL DEFAULT 0
 
 --[TblShippingCompany]
 IF OBJECT_ID(N'dbo.TblShippingCompany', N'U') IS NULL CREATE TABLE [dbo].[TblShippingCompany] (
+    [Del] int NULL DEFAULT 0,
     [ShippingComID] bigint NULL DEFAULT 0,
     [ShippingComName] nvarchar(250) NULL)
+IF COL_LENGTH(N'dbo.TblShippingCompany', N'Del') IS NULL ALTER TABLE [dbo].[TblShippingCompany] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblShippingCompany', N'ShippingComID') IS NULL ALTER TABLE [dbo].[TblShippingCompany] ADD [ShippingComID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblShippingCompany', N'ShippingComName') IS NULL ALTER TABLE [dbo].[TblShippingCompany] ADD [ShippingComName] nvarchar(250) NULL
 
@@ -5725,7 +5681,7 @@ IF OBJECT_ID(N'dbo.TblSick', N'U') IS NULL CREATE TABLE [dbo].[TblSick] (
     [AgeMonths] nvarchar(250) NULL,
     [BirthDate] datetime NULL,
     [BloodGroup] nvarchar(250) NULL,
-    [CardType] bigint NULL DEFAULT 0,
+    [CardType] nvarchar(250) NULL,
     [ChCompany] bit NULL DEFAULT 0,
     [ChPrivate] bit NULL DEFAULT 0,
     [ComNo] bigint NULL DEFAULT 0,
@@ -5755,7 +5711,7 @@ IF OBJECT_ID(N'dbo.TblSick', N'U') IS NULL CREATE TABLE [dbo].[TblSick] (
 IF COL_LENGTH(N'dbo.TblSick', N'AgeMonths') IS NULL ALTER TABLE [dbo].[TblSick] ADD [AgeMonths] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSick', N'BirthDate') IS NULL ALTER TABLE [dbo].[TblSick] ADD [BirthDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblSick', N'BloodGroup') IS NULL ALTER TABLE [dbo].[TblSick] ADD [BloodGroup] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSick', N'CardType') IS NULL ALTER TABLE [dbo].[TblSick] ADD [CardType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSick', N'CardType') IS NULL ALTER TABLE [dbo].[TblSick] ADD [CardType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSick', N'ChCompany') IS NULL ALTER TABLE [dbo].[TblSick] ADD [ChCompany] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSick', N'ChPrivate') IS NULL ALTER TABLE [dbo].[TblSick] ADD [ChPrivate] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSick', N'ComNo') IS NULL ALTER TABLE [dbo].[TblSick] ADD [ComNo] bigint NULL DEFAULT 0
@@ -5809,6 +5765,7 @@ IF OBJECT_ID(N'dbo.TblSilaBranchLocalCopy', N'U') IS NULL CREATE TABLE [dbo].[Tb
     [MachineName] nvarchar(250) NULL,
     [ProgramVersion] nvarchar(250) NULL,
     [ReconcileDiff] int NULL DEFAULT 0,
+    [ReconcileText] nvarchar(max) NULL,
     [ReconcileUtc] datetime2(0) NULL,
     [RegisteredUtc] datetime2(0) NULL,
     [ServerName] nvarchar(250) NULL)
@@ -5820,6 +5777,7 @@ IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'MachineKey') IS NULL ALTER TABLE 
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'MachineName') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [MachineName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'ProgramVersion') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [ProgramVersion] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'ReconcileDiff') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [ReconcileDiff] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'ReconcileText') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [ReconcileText] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'ReconcileUtc') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [ReconcileUtc] datetime2(0) NULL
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'RegisteredUtc') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [RegisteredUtc] datetime2(0) NULL
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'ServerName') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [ServerName] nvarchar(250) NULL
@@ -5841,11 +5799,11 @@ IF COL_LENGTH(N'dbo.TblSilaBranchSeedLink', N'SeedId') IS NULL ALTER TABLE [dbo]
 IF OBJECT_ID(N'dbo.TblSlahiaDate', N'U') IS NULL CREATE TABLE [dbo].[TblSlahiaDate] (
     [ItemID] bigint NULL DEFAULT 0,
     [SlahiaDate] date NULL,
-    [SlahiaMelsavel] nvarchar(250) NULL,
+    [SlahiaMelsavel] decimal(18,3) NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblSlahiaDate', N'ItemID') IS NULL ALTER TABLE [dbo].[TblSlahiaDate] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSlahiaDate', N'SlahiaDate') IS NULL ALTER TABLE [dbo].[TblSlahiaDate] ADD [SlahiaDate] date NULL
-IF COL_LENGTH(N'dbo.TblSlahiaDate', N'SlahiaMelsavel') IS NULL ALTER TABLE [dbo].[TblSlahiaDate] ADD [SlahiaMelsavel] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSlahiaDate', N'SlahiaMelsavel') IS NULL ALTER TABLE [dbo].[TblSlahiaDate] ADD [SlahiaMelsavel] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSlahiaDate', N'StoreID') IS NULL ALTER TABLE [dbo].[TblSlahiaDate] ADD [StoreID] bigint NULL DEFAULT 0
 
 --[TblStore]
@@ -5853,11 +5811,15 @@ IF OBJECT_ID(N'dbo.TblStore', N'U') IS NULL CREATE TABLE [dbo].[TblStore] (
     [StoreID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [BranchID] bigint NULL DEFAULT 0,
     [FixedAssetID] bigint NULL DEFAULT 0,
+    [ItemID] bigint NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
     [NetPeriodBaseQuantity] decimal(18,3) NULL DEFAULT 0,
     [StoreName] nvarchar(250) NULL,
     [StoreTreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblStore', N'BranchID') IS NULL ALTER TABLE [dbo].[TblStore] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStore', N'FixedAssetID') IS NULL ALTER TABLE [dbo].[TblStore] ADD [FixedAssetID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblStore', N'ItemID') IS NULL ALTER TABLE [dbo].[TblStore] ADD [ItemID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblStore', N'Name') IS NULL ALTER TABLE [dbo].[TblStore] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblStore', N'NetPeriodBaseQuantity') IS NULL ALTER TABLE [dbo].[TblStore] ADD [NetPeriodBaseQuantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStore', N'StoreName') IS NULL ALTER TABLE [dbo].[TblStore] ADD [StoreName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblStore', N'StoreTreeID') IS NULL ALTER TABLE [dbo].[TblStore] ADD [StoreTreeID] bigint NULL DEFAULT 0
@@ -5865,12 +5827,16 @@ IF COL_LENGTH(N'dbo.TblStore', N'StoreTreeID') IS NULL ALTER TABLE [dbo].[TblSto
 --[TblStoreItem]
 IF OBJECT_ID(N'dbo.TblStoreItem', N'U') IS NULL CREATE TABLE [dbo].[TblStoreItem] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ItemCost] decimal(21,6) NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
+    [Qty] decimal(18,3) NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0,
-    [StoreMelsavel] nvarchar(250) NULL)
+    [StoreMelsavel] decimal(18,3) NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblStoreItem', N'ItemCost') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [ItemCost] decimal(21,6) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreItem', N'ItemID') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [ItemID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblStoreItem', N'Qty') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [Qty] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreItem', N'StoreID') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [StoreID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblStoreItem', N'StoreMelsavel') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [StoreMelsavel] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblStoreItem', N'StoreMelsavel') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [StoreMelsavel] decimal(18,3) NULL DEFAULT 0
 
 --[TblStoreOrderNotice]
 IF OBJECT_ID(N'dbo.TblStoreOrderNotice', N'U') IS NULL CREATE TABLE [dbo].[TblStoreOrderNotice] (
@@ -5878,7 +5844,7 @@ IF OBJECT_ID(N'dbo.TblStoreOrderNotice', N'U') IS NULL CREATE TABLE [dbo].[TblSt
     [ConnectorID] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [OrderID] bigint NULL DEFAULT 0,
-    [ReceivedAtUtc] datetime NULL,
+    [ReceivedAtUtc] datetime2(7) NULL,
     [RequestID] uniqueidentifier NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -5886,7 +5852,7 @@ IF OBJECT_ID(N'dbo.TblStoreOrderNotice', N'U') IS NULL CREATE TABLE [dbo].[TblSt
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'ConnectorID') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [ConnectorID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'Del') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'OrderID') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [OrderID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'ReceivedAtUtc') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [ReceivedAtUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'ReceivedAtUtc') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [ReceivedAtUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'RequestID') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [RequestID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [SaveTime] time(7) NULL
@@ -5896,9 +5862,9 @@ IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'SaveUser') IS NULL ALTER TABLE [dbo]
 IF OBJECT_ID(N'dbo.TblStoreOrderNoticeEpoch', N'U') IS NULL CREATE TABLE [dbo].[TblStoreOrderNoticeEpoch] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
-    [StartedAtUtc] datetime NULL)
+    [StartedAtUtc] datetime2(7) NULL)
 IF COL_LENGTH(N'dbo.TblStoreOrderNoticeEpoch', N'Del') IS NULL ALTER TABLE [dbo].[TblStoreOrderNoticeEpoch] ADD [Del] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblStoreOrderNoticeEpoch', N'StartedAtUtc') IS NULL ALTER TABLE [dbo].[TblStoreOrderNoticeEpoch] ADD [StartedAtUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblStoreOrderNoticeEpoch', N'StartedAtUtc') IS NULL ALTER TABLE [dbo].[TblStoreOrderNoticeEpoch] ADD [StartedAtUtc] datetime2(7) NULL
 
 --[TblSubLedgerControl]
 IF OBJECT_ID(N'dbo.TblSubLedgerControl', N'U') IS NULL CREATE TABLE [dbo].[TblSubLedgerControl] (
@@ -5910,7 +5876,7 @@ IF OBJECT_ID(N'dbo.TblSubLedgerControl', N'U') IS NULL CREATE TABLE [dbo].[TblSu
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
-    [PartyType] bigint NULL DEFAULT 0,
+    [PartyType] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -5924,7 +5890,7 @@ IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'EditDate') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'EditTime') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'EditUser') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'Note') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [Note] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'PartyType') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [PartyType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'PartyType') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [PartyType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -6017,20 +5983,20 @@ IF OBJECT_ID(N'dbo.TblTarkeba', N'U') IS NULL CREATE TABLE [dbo].[TblTarkeba] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [EnterKmia] nvarchar(250) NULL,
     [ItemID] bigint NULL DEFAULT 0,
-    [ItemKmia] nvarchar(250) NULL,
+    [ItemKmia] decimal(18,3) NULL DEFAULT 0,
     [ItemType] bigint NULL DEFAULT 0,
-    [Kmia] nvarchar(250) NULL,
+    [Kmia] decimal(18,3) NULL DEFAULT 0,
     [MontajID] bigint NULL DEFAULT 0,
-    [MontajKmia] nvarchar(250) NULL,
+    [MontajKmia] decimal(18,3) NULL DEFAULT 0,
     [MontajUnitID] bigint NULL DEFAULT 0,
     [UnitID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblTarkeba', N'EnterKmia') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [EnterKmia] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTarkeba', N'ItemID') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [ItemID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTarkeba', N'ItemKmia') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [ItemKmia] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTarkeba', N'ItemKmia') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [ItemKmia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTarkeba', N'ItemType') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [ItemType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTarkeba', N'Kmia') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [Kmia] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTarkeba', N'Kmia') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [Kmia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTarkeba', N'MontajID') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [MontajID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTarkeba', N'MontajKmia') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [MontajKmia] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTarkeba', N'MontajKmia') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [MontajKmia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTarkeba', N'MontajUnitID') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [MontajUnitID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTarkeba', N'UnitID') IS NULL ALTER TABLE [dbo].[TblTarkeba] ADD [UnitID] bigint NULL DEFAULT 0
 
@@ -6052,7 +6018,7 @@ IF COL_LENGTH(N'dbo.TblTarkebaExpense', N'TreeID') IS NULL ALTER TABLE [dbo].[Tb
 --[TblTelegramBotUsageLimit]
 IF OBJECT_ID(N'dbo.TblTelegramBotUsageLimit', N'U') IS NULL CREATE TABLE [dbo].[TblTelegramBotUsageLimit] (
     [ActualCostUsd] decimal(18,3) NULL DEFAULT 0,
-    [AiRequestCount] bigint NULL DEFAULT 0,
+    [AiRequestCount] int NULL DEFAULT 0,
     [CachedTokens] nvarchar(250) NULL,
     [ChatID] bigint NULL DEFAULT 0,
     [EstimatedCostUsd] decimal(18,3) NULL DEFAULT 0,
@@ -6066,7 +6032,7 @@ IF OBJECT_ID(N'dbo.TblTelegramBotUsageLimit', N'U') IS NULL CREATE TABLE [dbo].[
     [UsageDate] date NULL,
     [UserNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'ActualCostUsd') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [ActualCostUsd] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'AiRequestCount') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [AiRequestCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'AiRequestCount') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [AiRequestCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'CachedTokens') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [CachedTokens] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'ChatID') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [ChatID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'EstimatedCostUsd') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [EstimatedCostUsd] decimal(18,3) NULL DEFAULT 0
@@ -6086,7 +6052,10 @@ IF OBJECT_ID(N'dbo.TblTelegramBotUser', N'U') IS NULL CREATE TABLE [dbo].[TblTel
     [ChatId] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DisplayName] nvarchar(250) NULL,
-    [FirstSeenAt] datetime NULL,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [FirstSeenAt] datetime2(7) NULL,
     [LastLoginAt] datetime NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -6098,7 +6067,10 @@ IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'ApprovedByUser') IS NULL ALTER TABLE 
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'ChatId') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [ChatId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'Del') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'DisplayName') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [DisplayName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'FirstSeenAt') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [FirstSeenAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'EditDate') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [EditDate] date NULL
+IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'EditTime') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [EditTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'EditUser') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'FirstSeenAt') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [FirstSeenAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'LastLoginAt') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [LastLoginAt] datetime NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [SaveTime] time(7) NULL
@@ -6123,11 +6095,11 @@ IF OBJECT_ID(N'dbo.TblTelegramConversation', N'U') IS NULL CREATE TABLE [dbo].[T
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
-    [StartedAt] datetime NULL,
+    [StartedAt] datetime2(7) NULL,
     [Status] nvarchar(250) NULL,
     [SummaryUpToMessageID] bigint NULL DEFAULT 0,
     [TelegramUserId] bigint NULL DEFAULT 0,
-    [TurnCount] bigint NULL DEFAULT 0,
+    [TurnCount] int NULL DEFAULT 0,
     [UserNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'ChatId') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [ChatId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'Del') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [Del] int NULL DEFAULT 0
@@ -6142,11 +6114,11 @@ IF COL_LENGTH(N'dbo.TblTelegramConversation', N'RollingSummary') IS NULL ALTER T
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [SaveUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTelegramConversation', N'StartedAt') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [StartedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblTelegramConversation', N'StartedAt') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [StartedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'Status') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [Status] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'SummaryUpToMessageID') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [SummaryUpToMessageID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'TelegramUserId') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [TelegramUserId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTelegramConversation', N'TurnCount') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [TurnCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTelegramConversation', N'TurnCount') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [TurnCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'UserNo') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [UserNo] bigint NULL DEFAULT 0
 
 --[TblTelegramMessage]
@@ -6222,7 +6194,8 @@ IF COL_LENGTH(N'dbo.TblTelegramUserPreference', N'UserNo') IS NULL ALTER TABLE [
 IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [TreeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AccountClass] nvarchar(250) NULL,
-    [AccountClassManual] nvarchar(250) NULL,
+    [AccountClassManual] bit NULL DEFAULT 0,
+    [Amount] decimal(18,3) NULL DEFAULT 0,
     [CarColor] nvarchar(250) NULL,
     [CarCountry] nvarchar(250) NULL,
     [CardParentOverrideID] bigint NULL DEFAULT 0,
@@ -6232,11 +6205,12 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [CarMoreInfo] nvarchar(250) NULL,
     [CarName] nvarchar(250) NULL,
     [CarYearMade] nvarchar(250) NULL,
-    [CheckInDate] bit NULL DEFAULT 0,
-    [CheckOutDate] bit NULL DEFAULT 0,
+    [CheckInDate] datetime NULL,
+    [CheckOutDate] datetime NULL,
     [ChShowInAllTreeCost] bit NULL DEFAULT 0,
     [ContCode] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
+    [DisplayName] nvarchar(250) NULL,
     [DocumentClassification] tinyint NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time NULL,
@@ -6265,12 +6239,15 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [MelsavelFirstDa] decimal(18,3) NULL DEFAULT 0,
     [MelsavelFirstMa] decimal(18,3) NULL DEFAULT 0,
     [MobileNo] nvarchar(250) NULL,
+    [Name] nvarchar(250) NULL,
     [ParentID] bigint NULL DEFAULT 0,
+    [PayrollGroup] nvarchar(100) NULL,
     [RealCheckOutDate] datetime NULL,
-    [RoomStatus] nvarchar(250) NULL,
+    [RoomStatus] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time NULL,
     [SaveUser] bigint NULL DEFAULT 0,
+    [ShiftSettlementTreeID] bigint NULL DEFAULT 0,
     [TreeAddress] nvarchar(max) NULL,
     [TreeCity] nvarchar(250) NULL,
     [TreeCostID] bigint NULL DEFAULT 0,
@@ -6278,11 +6255,11 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [TreeDetails] nvarchar(max) NULL,
     [TreeGroup] nvarchar(250) NULL,
     [TreeID_1] bigint NULL DEFAULT 0,
-    [TreeIdNumber] bigint NULL DEFAULT 0,
-    [TreeIdType] bigint NULL DEFAULT 0,
+    [TreeIdNumber] nvarchar(250) NULL,
+    [TreeIdType] nvarchar(250) NULL,
     [TreeLevel] bigint NULL DEFAULT 0,
     [TreeLocation] nvarchar(250) NULL,
-    [TreeMelsavel] nvarchar(250) NULL,
+    [TreeMelsavel] decimal(18,3) NULL DEFAULT 0,
     [TreeName] nvarchar(250) NULL,
     [TreeNat] nvarchar(250) NULL,
     [TreeNote] nvarchar(max) NULL,
@@ -6292,7 +6269,8 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [TreeType] nvarchar(250) NULL,
     [WelvezoDriverTreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblTree', N'AccountClass') IS NULL ALTER TABLE [dbo].[TblTree] ADD [AccountClass] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTree', N'AccountClassManual') IS NULL ALTER TABLE [dbo].[TblTree] ADD [AccountClassManual] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTree', N'AccountClassManual') IS NULL ALTER TABLE [dbo].[TblTree] ADD [AccountClassManual] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTree', N'Amount') IS NULL ALTER TABLE [dbo].[TblTree] ADD [Amount] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'CarColor') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarColor] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'CarCountry') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarCountry] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'CardParentOverrideID') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CardParentOverrideID] bigint NULL DEFAULT 0
@@ -6302,11 +6280,12 @@ IF COL_LENGTH(N'dbo.TblTree', N'CarMeter') IS NULL ALTER TABLE [dbo].[TblTree] A
 IF COL_LENGTH(N'dbo.TblTree', N'CarMoreInfo') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarMoreInfo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'CarName') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'CarYearMade') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarYearMade] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTree', N'CheckInDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CheckInDate] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTree', N'CheckOutDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CheckOutDate] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTree', N'CheckInDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CheckInDate] datetime NULL
+IF COL_LENGTH(N'dbo.TblTree', N'CheckOutDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CheckOutDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblTree', N'ChShowInAllTreeCost') IS NULL ALTER TABLE [dbo].[TblTree] ADD [ChShowInAllTreeCost] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'ContCode') IS NULL ALTER TABLE [dbo].[TblTree] ADD [ContCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'Del') IS NULL ALTER TABLE [dbo].[TblTree] ADD [Del] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTree', N'DisplayName') IS NULL ALTER TABLE [dbo].[TblTree] ADD [DisplayName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblTree] ADD [DocumentClassification] tinyint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'EditDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblTree', N'EditTime') IS NULL ALTER TABLE [dbo].[TblTree] ADD [EditTime] time NULL
@@ -6335,12 +6314,15 @@ IF COL_LENGTH(N'dbo.TblTree', N'MarbleWasteExpenseTreeID') IS NULL ALTER TABLE [
 IF COL_LENGTH(N'dbo.TblTree', N'MelsavelFirstDa') IS NULL ALTER TABLE [dbo].[TblTree] ADD [MelsavelFirstDa] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'MelsavelFirstMa') IS NULL ALTER TABLE [dbo].[TblTree] ADD [MelsavelFirstMa] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'MobileNo') IS NULL ALTER TABLE [dbo].[TblTree] ADD [MobileNo] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTree', N'Name') IS NULL ALTER TABLE [dbo].[TblTree] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'ParentID') IS NULL ALTER TABLE [dbo].[TblTree] ADD [ParentID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTree', N'PayrollGroup') IS NULL ALTER TABLE [dbo].[TblTree] ADD [PayrollGroup] nvarchar(100) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'RealCheckOutDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [RealCheckOutDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblTree', N'RoomStatus') IS NULL ALTER TABLE [dbo].[TblTree] ADD [RoomStatus] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTree', N'RoomStatus') IS NULL ALTER TABLE [dbo].[TblTree] ADD [RoomStatus] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblTree', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblTree] ADD [SaveTime] time NULL
 IF COL_LENGTH(N'dbo.TblTree', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblTree] ADD [SaveUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTree', N'ShiftSettlementTreeID') IS NULL ALTER TABLE [dbo].[TblTree] ADD [ShiftSettlementTreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'TreeAddress') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeAddress] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeCity') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeCity] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeCostID') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeCostID] bigint NULL DEFAULT 0
@@ -6348,11 +6330,11 @@ IF COL_LENGTH(N'dbo.TblTree', N'TreeCurrID') IS NULL ALTER TABLE [dbo].[TblTree]
 IF COL_LENGTH(N'dbo.TblTree', N'TreeDetails') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeDetails] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeGroup') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeGroup] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeID_1') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeID_1] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTree', N'TreeIdNumber') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeIdNumber] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTree', N'TreeIdType') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeIdType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTree', N'TreeIdNumber') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeIdNumber] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTree', N'TreeIdType') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeIdType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeLevel') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeLevel] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'TreeLocation') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeLocation] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTree', N'TreeMelsavel') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeMelsavel] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTree', N'TreeMelsavel') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeMelsavel] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'TreeName') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeNat') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeNat] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeNote') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeNote] nvarchar(max) NULL
@@ -6368,49 +6350,53 @@ IF OBJECT_ID(N'dbo.TblTreeCost', N'U') IS NULL CREATE TABLE [dbo].[TblTreeCost] 
     [Del] int NULL DEFAULT 0,
     [HideTreeCost] bit NULL DEFAULT 0,
     [MobileNo] nvarchar(250) NULL,
+    [Name] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [TreeCostName] nvarchar(max) NULL,
-    [TreeCostNo] decimal(18,3) NULL DEFAULT 0,
+    [TreeCostNo] nvarchar(250) NULL,
     [TreeGroup] nvarchar(250) NULL,
     [TreeID] bigint NULL DEFAULT 0,
     [TreeLevel] bigint NULL DEFAULT 0,
+    [TreeMelsavel] decimal(18,3) NULL DEFAULT 0,
     [TreeName] nvarchar(250) NULL,
     [TreeNote] nvarchar(max) NULL,
-    [TreeNum] bigint NULL DEFAULT 0,
+    [TreeNum] nvarchar(250) NULL,
     [TreeNumDoted] nvarchar(250) NULL,
     [TreeParentID] bigint NULL DEFAULT 0,
-    [TreeType] bigint NULL DEFAULT 0)
+    [TreeType] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblTreeCost', N'Del') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeCost', N'HideTreeCost') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [HideTreeCost] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeCost', N'MobileNo') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [MobileNo] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTreeCost', N'Name') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeCostName') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeCostName] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeCostNo') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeCostNo] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeCostNo') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeCostNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeGroup') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeGroup] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeID') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeLevel') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeLevel] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeMelsavel') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeMelsavel] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeName') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeNote') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeNote] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeNum') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeNum] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeNum') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeNum] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeNumDoted') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeNumDoted] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeParentID') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeParentID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeType') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeType') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeType] nvarchar(250) NULL
 
 --[TblTreeMelsavel]
 IF OBJECT_ID(N'dbo.TblTreeMelsavel', N'U') IS NULL CREATE TABLE [dbo].[TblTreeMelsavel] (
     [AvgCurrSarf] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
-    [TreeCurrMelsavel] nvarchar(250) NULL,
+    [TreeCurrMelsavel] decimal(18,3) NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblTreeMelsavel', N'AvgCurrSarf') IS NULL ALTER TABLE [dbo].[TblTreeMelsavel] ADD [AvgCurrSarf] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeMelsavel', N'CurrID') IS NULL ALTER TABLE [dbo].[TblTreeMelsavel] ADD [CurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeMelsavel', N'TreeCostID') IS NULL ALTER TABLE [dbo].[TblTreeMelsavel] ADD [TreeCostID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTreeMelsavel', N'TreeCurrMelsavel') IS NULL ALTER TABLE [dbo].[TblTreeMelsavel] ADD [TreeCurrMelsavel] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTreeMelsavel', N'TreeCurrMelsavel') IS NULL ALTER TABLE [dbo].[TblTreeMelsavel] ADD [TreeCurrMelsavel] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeMelsavel', N'TreeID') IS NULL ALTER TABLE [dbo].[TblTreeMelsavel] ADD [TreeID] bigint NULL DEFAULT 0
 
 --[TblTreeStatic]
@@ -6508,17 +6494,31 @@ IF COL_LENGTH(N'dbo.TblTreeStatic', N'TreeID_TotalShra') IS NULL ALTER TABLE [db
 --[TblUnity]
 IF OBJECT_ID(N'dbo.TblUnity', N'U') IS NULL CREATE TABLE [dbo].[TblUnity] (
     [UnitID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [DocumentDateTaslem] nvarchar(250) NULL,
+    [Aladad] decimal(18,3) NULL DEFAULT 0,
+    [DocumentDateTaslem] datetime NULL,
+    [DocumentNo] nvarchar(200) NULL,
     [EstehqaqDate] datetime NULL,
+    [IsDefault] bit NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
-    [UnitDefult] bigint NULL DEFAULT 0,
+    [ItemMelsavel] decimal(18,3) NULL DEFAULT 0,
+    [Position] nvarchar(250) NULL,
+    [Price] decimal(18,3) NULL DEFAULT 0,
+    [QaidID] bigint NULL DEFAULT 0,
+    [UnitDefult] decimal(18,3) NULL DEFAULT 0,
     [UnitKmia] decimal(18,3) NULL DEFAULT 0,
     [UnitName] nvarchar(max) NULL,
     [UnitSar] decimal(18,3) NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblUnity', N'DocumentDateTaslem') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [DocumentDateTaslem] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblUnity', N'Aladad') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [Aladad] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblUnity', N'DocumentDateTaslem') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [DocumentDateTaslem] datetime NULL
+IF COL_LENGTH(N'dbo.TblUnity', N'DocumentNo') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [DocumentNo] nvarchar(200) NULL
 IF COL_LENGTH(N'dbo.TblUnity', N'EstehqaqDate') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [EstehqaqDate] datetime NULL
+IF COL_LENGTH(N'dbo.TblUnity', N'IsDefault') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [IsDefault] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'ItemID') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [ItemID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblUnity', N'UnitDefult') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitDefult] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblUnity', N'ItemMelsavel') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [ItemMelsavel] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblUnity', N'Position') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [Position] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblUnity', N'Price') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [Price] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblUnity', N'QaidID') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [QaidID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblUnity', N'UnitDefult') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitDefult] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'UnitKmia') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitKmia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'UnitName') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitName] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblUnity', N'UnitSar') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitSar] decimal(18,3) NULL DEFAULT 0
@@ -6537,9 +6537,6 @@ IF OBJECT_ID(N'dbo.TblUser', N'U') IS NULL CREATE TABLE [dbo].[TblUser] (
     [IsShiftEmployee] int NULL DEFAULT 0,
     [KhazenaID] bigint NULL DEFAULT 0,
     [PaletteName] nvarchar(250) NULL,
-    [PrincipalID] bigint NULL DEFAULT 0,
-    [PrincipalType] bigint NULL DEFAULT 0,
-    [ResourceKey] nvarchar(250) NULL,
     [SkinName] nvarchar(250) NULL,
     [StoreID] bigint NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
@@ -6557,9 +6554,6 @@ IF COL_LENGTH(N'dbo.TblUser', N'IsDoctor') IS NULL ALTER TABLE [dbo].[TblUser] A
 IF COL_LENGTH(N'dbo.TblUser', N'IsShiftEmployee') IS NULL ALTER TABLE [dbo].[TblUser] ADD [IsShiftEmployee] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'KhazenaID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [KhazenaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'PaletteName') IS NULL ALTER TABLE [dbo].[TblUser] ADD [PaletteName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblUser', N'PrincipalID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [PrincipalID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblUser', N'PrincipalType') IS NULL ALTER TABLE [dbo].[TblUser] ADD [PrincipalType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblUser', N'ResourceKey') IS NULL ALTER TABLE [dbo].[TblUser] ADD [ResourceKey] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblUser', N'SkinName') IS NULL ALTER TABLE [dbo].[TblUser] ADD [SkinName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblUser', N'StoreID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [StoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'TreeCostID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [TreeCostID] bigint NULL DEFAULT 0
@@ -6693,6 +6687,7 @@ IF OBJECT_ID(N'dbo.TblVelratoBranchOutbox', N'U') IS NULL CREATE TABLE [dbo].[Tb
     [Reason] varchar(40) NULL,
     [Ref] varchar(24) NULL,
     [SendState] nvarchar(250) NULL,
+    [Seq] bigint NULL DEFAULT 0,
     [State] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'BuiltChangeNo') IS NULL ALTER TABLE [dbo].[TblVelratoBranchOutbox] ADD [BuiltChangeNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'ChangeNo') IS NULL ALTER TABLE [dbo].[TblVelratoBranchOutbox] ADD [ChangeNo] bigint NULL DEFAULT 0
@@ -6706,6 +6701,7 @@ IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'ReadyUtc') IS NULL ALTER TABLE [d
 IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'Reason') IS NULL ALTER TABLE [dbo].[TblVelratoBranchOutbox] ADD [Reason] varchar(40) NULL
 IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'Ref') IS NULL ALTER TABLE [dbo].[TblVelratoBranchOutbox] ADD [Ref] varchar(24) NULL
 IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'SendState') IS NULL ALTER TABLE [dbo].[TblVelratoBranchOutbox] ADD [SendState] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'Seq') IS NULL ALTER TABLE [dbo].[TblVelratoBranchOutbox] ADD [Seq] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'State') IS NULL ALTER TABLE [dbo].[TblVelratoBranchOutbox] ADD [State] nvarchar(250) NULL
 
 --[TblVelratoBranchSeedState]
@@ -6733,11 +6729,13 @@ IF OBJECT_ID(N'dbo.TblVelratoBranchSeedTouch', N'U') IS NULL CREATE TABLE [dbo].
     [Action] char(1) NULL,
     [BeforePrint] char(64) NULL,
     [Family] nvarchar(250) NULL,
-    [HeaderKey] bigint NULL DEFAULT 0)
+    [HeaderKey] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblVelratoBranchSeedTouch', N'Action') IS NULL ALTER TABLE [dbo].[TblVelratoBranchSeedTouch] ADD [Action] char(1) NULL
 IF COL_LENGTH(N'dbo.TblVelratoBranchSeedTouch', N'BeforePrint') IS NULL ALTER TABLE [dbo].[TblVelratoBranchSeedTouch] ADD [BeforePrint] char(64) NULL
 IF COL_LENGTH(N'dbo.TblVelratoBranchSeedTouch', N'Family') IS NULL ALTER TABLE [dbo].[TblVelratoBranchSeedTouch] ADD [Family] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoBranchSeedTouch', N'HeaderKey') IS NULL ALTER TABLE [dbo].[TblVelratoBranchSeedTouch] ADD [HeaderKey] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblVelratoBranchSeedTouch', N'UserNo') IS NULL ALTER TABLE [dbo].[TblVelratoBranchSeedTouch] ADD [UserNo] bigint NULL DEFAULT 0
 
 --[TblVelratoBranchServer]
 IF OBJECT_ID(N'dbo.TblVelratoBranchServer', N'U') IS NULL CREATE TABLE [dbo].[TblVelratoBranchServer] (
@@ -6788,14 +6786,14 @@ IF COL_LENGTH(N'dbo.TblVelratoInvoiceAdmission', N'InvoiceNumber') IS NULL ALTER
 --[TblVelratoServiceJob]
 IF OBJECT_ID(N'dbo.TblVelratoServiceJob', N'U') IS NULL CREATE TABLE [dbo].[TblVelratoServiceJob] (
     [JobID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Attempts] nvarchar(250) NULL,
+    [Attempts] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DurationMs] nvarchar(250) NULL,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [FinishedUtc] datetime NULL,
-    [Kind] bigint NULL DEFAULT 0,
+    [Kind] nvarchar(250) NULL,
     [LeaseOwner] nvarchar(250) NULL,
     [LeaseToken] nvarchar(250) NULL,
     [LeaseUntilUtc] datetime NULL,
@@ -6815,14 +6813,14 @@ IF OBJECT_ID(N'dbo.TblVelratoServiceJob', N'U') IS NULL CREATE TABLE [dbo].[TblV
     [ScopeKey] nvarchar(250) NULL,
     [StartedUtc] datetime NULL,
     [State] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'Attempts') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [Attempts] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'Attempts') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [Attempts] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'Del') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'DurationMs') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [DurationMs] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'EditDate') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'EditTime') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'EditUser') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'FinishedUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [FinishedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'Kind') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [Kind] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'Kind') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [Kind] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'LeaseOwner') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [LeaseOwner] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'LeaseToken') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [LeaseToken] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'LeaseUntilUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [LeaseUntilUtc] datetime NULL
@@ -6845,32 +6843,32 @@ IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'State') IS NULL ALTER TABLE [dbo].[
 
 --[TblVelratoServiceJobKind]
 IF OBJECT_ID(N'dbo.TblVelratoServiceJobKind', N'U') IS NULL CREATE TABLE [dbo].[TblVelratoServiceJobKind] (
-    [AllowedHourFrom] bit NULL DEFAULT 0,
-    [AllowedHourTo] bit NULL DEFAULT 0,
+    [AllowedHourFrom] int NULL DEFAULT 0,
+    [AllowedHourTo] int NULL DEFAULT 0,
     [Caption] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [Enabled] nvarchar(250) NULL,
-    [IntervalMinutes] bigint NULL DEFAULT 0,
-    [Kind] bigint NULL DEFAULT 0,
+    [IntervalMinutes] int NULL DEFAULT 0,
+    [Kind] nvarchar(250) NULL,
     [LastResult] nvarchar(250) NULL,
     [LastRunUtc] datetime NULL,
-    [NextRunUtc] datetime NULL)
-IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'AllowedHourFrom') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [AllowedHourFrom] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'AllowedHourTo') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [AllowedHourTo] bit NULL DEFAULT 0
+    [NextRunUtc] datetime2(7) NULL)
+IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'AllowedHourFrom') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [AllowedHourFrom] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'AllowedHourTo') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [AllowedHourTo] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Caption') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Caption] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Del') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'EditDate') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'EditTime') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'EditUser') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Enabled') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Enabled] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'IntervalMinutes') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [IntervalMinutes] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Kind') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Kind] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'IntervalMinutes') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [IntervalMinutes] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Kind') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Kind] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'LastResult') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [LastResult] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'LastRunUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [LastRunUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'NextRunUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [NextRunUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'NextRunUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [NextRunUtc] datetime2(7) NULL
 
 --[TblVelratoServiceJobWorker]
 IF OBJECT_ID(N'dbo.TblVelratoServiceJobWorker', N'U') IS NULL CREATE TABLE [dbo].[TblVelratoServiceJobWorker] (
@@ -6902,17 +6900,27 @@ IF OBJECT_ID(N'dbo.TblWelvezoDriver', N'U') IS NULL CREATE TABLE [dbo].[TblWelve
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
+    [DriverCar2No] bigint NULL DEFAULT 0,
+    [DriverCarNo] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [HideWelvezoDriver] bit NULL DEFAULT 0,
+    [WelvezoDriverAlwasf] nvarchar(max) NULL,
     [WelvezoDriverName] nvarchar(250) NULL,
-    [WelvezoDriverNo] bigint NULL DEFAULT 0)
+    [WelvezoDriverNo] bigint NULL DEFAULT 0,
+    [WelvezoDriverTreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'Del') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [DeleteUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'DriverCar2No') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [DriverCar2No] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'DriverCarNo') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [DriverCarNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'EditDate') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'EditUser') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'HideWelvezoDriver') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [HideWelvezoDriver] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'WelvezoDriverAlwasf') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [WelvezoDriverAlwasf] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'WelvezoDriverName') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [WelvezoDriverName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'WelvezoDriverNo') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [WelvezoDriverNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'WelvezoDriverTreeID') IS NULL ALTER TABLE [dbo].[TblWelvezoDriver] ADD [WelvezoDriverTreeID] bigint NULL DEFAULT 0
 
 --[TblWelvezoNaqlCity]
 IF OBJECT_ID(N'dbo.TblWelvezoNaqlCity', N'U') IS NULL CREATE TABLE [dbo].[TblWelvezoNaqlCity] (
@@ -6928,15 +6936,25 @@ IF OBJECT_ID(N'dbo.TblWelvezoNaqlList', N'U') IS NULL CREATE TABLE [dbo].[TblWel
     [DeleteUser] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [WelvezoHajezKmia] nvarchar(250) NULL,
     [WelvezoHajezType] bigint NULL DEFAULT 0,
-    [WelvezoNaqlListName] nvarchar(250) NULL)
+    [WelvezoNaqlCityID] bigint NULL DEFAULT 0,
+    [WelvezoNaqlListAlwasf] nvarchar(max) NULL,
+    [WelvezoNaqlListName] nvarchar(250) NULL,
+    [WelvezoNaqlListNo] bigint NULL DEFAULT 0,
+    [WelvezoNaqlQema] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'Del') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [DeleteUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'EditDate') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'EditUser') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoHajezKmia') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoHajezKmia] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoHajezType') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoHajezType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlCityID') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlCityID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlListAlwasf') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlListAlwasf] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlListName') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlListName] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlListNo') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlListNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlQema') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlQema] decimal(18,3) NULL DEFAULT 0
 
 --[TblWelvezoNaqlListPrice]
 IF OBJECT_ID(N'dbo.TblWelvezoNaqlListPrice', N'U') IS NULL CREATE TABLE [dbo].[TblWelvezoNaqlListPrice] (
@@ -6944,283 +6962,11 @@ IF OBJECT_ID(N'dbo.TblWelvezoNaqlListPrice', N'U') IS NULL CREATE TABLE [dbo].[T
     [WelvezoHajezKmia] nvarchar(250) NULL,
     [WelvezoNaqlCityID] bigint NULL DEFAULT 0,
     [WelvezoNaqlListID] bigint NULL DEFAULT 0,
-    [WelvezoNaqlQema] nvarchar(250) NULL)
+    [WelvezoNaqlQema] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlListPrice', N'WelvezoHajezKmia') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlListPrice] ADD [WelvezoHajezKmia] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlListPrice', N'WelvezoNaqlCityID') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlListPrice] ADD [WelvezoNaqlCityID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlListPrice', N'WelvezoNaqlListID') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlListPrice] ADD [WelvezoNaqlListID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWelvezoNaqlListPrice', N'WelvezoNaqlQema') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlListPrice] ADD [WelvezoNaqlQema] nvarchar(250) NULL
-
---[TblWhatsAppAutomationRule]
-IF OBJECT_ID(N'dbo.TblWhatsAppAutomationRule', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppAutomationRule] (
-    [CreatedByUser] nvarchar(250) NULL,
-    [IsEnabled] bit NULL DEFAULT 0,
-    [RuleCode] nvarchar(250) NULL,
-    [TemplateCode] nvarchar(250) NULL,
-    [TriggerCode] nvarchar(250) NULL,
-    [UpdatedAtUtc] datetime NULL,
-    [UpdatedByUser] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'CreatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [CreatedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'IsEnabled') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [IsEnabled] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'RuleCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [RuleCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'TemplateCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [TemplateCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'TriggerCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [TriggerCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'UpdatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [UpdatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'UpdatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [UpdatedByUser] nvarchar(250) NULL
-
---[TblWhatsAppBatch]
-IF OBJECT_ID(N'dbo.TblWhatsAppBatch', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppBatch] (
-    [BatchId] bigint NULL DEFAULT 0,
-    [CancellationRequested] bigint NULL DEFAULT 0,
-    [CompletedUtc] datetime NULL,
-    [CreatedBy] nvarchar(100) NULL,
-    [CreatedDeviceFingerprint] nvarchar(250) NULL,
-    [CreatedUtc] datetime2 NULL,
-    [DelayMaxSeconds] bigint NULL DEFAULT 0,
-    [DelayMinSeconds] bigint NULL DEFAULT 0,
-    [PauseEveryCount] bigint NULL DEFAULT 0,
-    [PauseMaxSeconds] bigint NULL DEFAULT 0,
-    [PauseMinSeconds] bigint NULL DEFAULT 0,
-    [PauseRequested] bigint NULL DEFAULT 0,
-    [RetryDefiniteFailures] nvarchar(250) NULL,
-    [RowVersion] rowversion NOT NULL,
-    [StartedUtc] datetime NULL,
-    [Status] nvarchar(250) NULL,
-    [ValidateNumbers] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'BatchId') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [BatchId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CancellationRequested') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CancellationRequested] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CompletedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CompletedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CreatedBy') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CreatedBy] nvarchar(100) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CreatedDeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CreatedDeviceFingerprint] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'DelayMaxSeconds') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [DelayMaxSeconds] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'DelayMinSeconds') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [DelayMinSeconds] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseEveryCount') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [PauseEveryCount] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseMaxSeconds') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [PauseMaxSeconds] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseMinSeconds') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [PauseMinSeconds] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseRequested') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [PauseRequested] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'RetryDefiniteFailures') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [RetryDefiniteFailures] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [RowVersion] rowversion NOT NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'StartedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [StartedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'Status') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [Status] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'ValidateNumbers') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [ValidateNumbers] nvarchar(250) NULL
-
---[TblWhatsAppConsent]
-IF OBJECT_ID(N'dbo.TblWhatsAppConsent', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppConsent] (
-    [ConsentId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AccountId] bigint NULL DEFAULT 0,
-    [ConsentStatus] nvarchar(250) NULL,
-    [CreatedAtUtc] datetime NULL,
-    [CreatedByUser] nvarchar(250) NULL,
-    [Evidence] nvarchar(250) NULL,
-    [EvidenceAtUtc] datetime NULL,
-    [RecipientE164] nvarchar(250) NULL,
-    [RowVersion] rowversion NOT NULL,
-    [Source] nvarchar(250) NULL,
-    [UpdatedAtUtc] datetime NULL,
-    [UpdatedByUser] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'AccountId') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [AccountId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'ConsentStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [ConsentStatus] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'CreatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [CreatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'CreatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [CreatedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'Evidence') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [Evidence] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'EvidenceAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [EvidenceAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'RecipientE164') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [RecipientE164] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [RowVersion] rowversion NOT NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'Source') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [Source] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'UpdatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [UpdatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'UpdatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [UpdatedByUser] nvarchar(250) NULL
-
---[TblWhatsAppDeviceConfig]
-IF OBJECT_ID(N'dbo.TblWhatsAppDeviceConfig', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppDeviceConfig] (
-    [DeviceConfigId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ConnectedNumber] bigint NULL DEFAULT 0,
-    [CreatedAtUtc] datetime NULL,
-    [CreatedByUser] nvarchar(250) NULL,
-    [DeviceFingerprint] nvarchar(250) NULL,
-    [DeviceMode] bigint NULL DEFAULT 0,
-    [DispatcherFingerprint] nvarchar(250) NULL,
-    [IsEnabled] bit NULL DEFAULT 0,
-    [OriginalFingerprint] nvarchar(250) NULL,
-    [PendingLocalCleanupSessionId] bigint NULL DEFAULT 0,
-    [PendingRemoteCleanupSessionId] bigint NULL DEFAULT 0,
-    [RowVersion] rowversion NOT NULL,
-    [SessionId] bigint NULL DEFAULT 0,
-    [SessionStatus] nvarchar(250) NULL,
-    [UpdatedAtUtc] datetime NULL,
-    [UpdatedByUser] nvarchar(250) NULL,
-    [WorkerLeaseActive] nvarchar(250) NULL,
-    [WorkerLeaseExpiresAtUtc] datetime NULL,
-    [WorkerLeaseOwner] nvarchar(250) NULL,
-    [WorkerLeaseToken] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'ConnectedNumber') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [ConnectedNumber] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'CreatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [CreatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'CreatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [CreatedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'DeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [DeviceFingerprint] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'DeviceMode') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [DeviceMode] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'DispatcherFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [DispatcherFingerprint] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'IsEnabled') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [IsEnabled] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'OriginalFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [OriginalFingerprint] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'PendingLocalCleanupSessionId') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [PendingLocalCleanupSessionId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'PendingRemoteCleanupSessionId') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [PendingRemoteCleanupSessionId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [RowVersion] rowversion NOT NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'SessionId') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [SessionId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'SessionStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [SessionStatus] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'UpdatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [UpdatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'UpdatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [UpdatedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'WorkerLeaseActive') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [WorkerLeaseActive] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'WorkerLeaseExpiresAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [WorkerLeaseExpiresAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'WorkerLeaseOwner') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [WorkerLeaseOwner] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'WorkerLeaseToken') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [WorkerLeaseToken] nvarchar(250) NULL
-
---[TblWhatsAppMediaBlob]
-IF OBJECT_ID(N'dbo.TblWhatsAppMediaBlob', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppMediaBlob] (
-    [MediaBlobId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [BatchId] bigint NULL DEFAULT 0,
-    [CompletedUtc] datetime NULL,
-    [MimeType] bigint NULL DEFAULT 0,
-    [RetainUntilUtc] datetime NULL,
-    [SafeFileName] nvarchar(250) NULL,
-    [Sha256] nvarchar(250) NULL,
-    [SizeBytes] bigint NULL DEFAULT 0,
-    [Status] nvarchar(250) NULL,
-    [TemporaryBytes] varbinary(max) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'BatchId') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [BatchId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'CompletedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [CompletedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'MimeType') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [MimeType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'RetainUntilUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [RetainUntilUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'SafeFileName') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [SafeFileName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'Sha256') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [Sha256] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'SizeBytes') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [SizeBytes] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'Status') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [Status] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'TemporaryBytes') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [TemporaryBytes] varbinary(max) NULL
-
---[TblWhatsAppOutbox]
-IF OBJECT_ID(N'dbo.TblWhatsAppOutbox', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppOutbox] (
-    [OutboxId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AssignedDispatcherFingerprint] nvarchar(250) NULL,
-    [AttemptCount] bigint NULL DEFAULT 0,
-    [BatchId] bigint NULL DEFAULT 0,
-    [CancellationRequested] nvarchar(250) NULL,
-    [CancellationRequestedAtUtc] datetime NULL,
-    [CancellationRequestedByUser] nvarchar(250) NULL,
-    [CompletedAtUtc] datetime NULL,
-    [CreatedAtUtc] datetime NULL,
-    [CreatedByUser] nvarchar(250) NULL,
-    [CreatedDeviceFingerprint] nvarchar(250) NULL,
-    [CreatedUtc] datetime2 NULL,
-    [DiagnosticCode] nvarchar(250) NULL,
-    [IsPaused] bit NULL DEFAULT 0,
-    [JobLeaseExpiresAtUtc] datetime NULL,
-    [JobLeaseOwner] nvarchar(250) NULL,
-    [JobLeaseToken] nvarchar(250) NULL,
-    [JobStatus] nvarchar(250) NULL,
-    [MessageKind] bigint NULL DEFAULT 0,
-    [MessageText] nvarchar(max) NULL,
-    [NextAttemptAtUtc] datetime NULL,
-    [ProviderMessageId] bigint NULL DEFAULT 0,
-    [ProviderStatus] nvarchar(250) NULL,
-    [RecipientE164] nvarchar(250) NULL,
-    [RequestId] uniqueidentifier NULL,
-    [SessionId] bigint NULL DEFAULT 0,
-    [SourceId] bigint NULL DEFAULT 0,
-    [SourceKind] nvarchar(50) NULL,
-    [UpdatedAtUtc] datetime NULL,
-    [UpdatedByUser] nvarchar(250) NULL,
-    [UserMessage] nvarchar(max) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'AssignedDispatcherFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [AssignedDispatcherFingerprint] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'AttemptCount') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [AttemptCount] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'BatchId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [BatchId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CancellationRequested') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CancellationRequested] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CancellationRequestedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CancellationRequestedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CancellationRequestedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CancellationRequestedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CompletedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CompletedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CreatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CreatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CreatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CreatedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CreatedDeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CreatedDeviceFingerprint] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'DiagnosticCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [DiagnosticCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'IsPaused') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [IsPaused] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'JobLeaseExpiresAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [JobLeaseExpiresAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'JobLeaseOwner') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [JobLeaseOwner] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'JobLeaseToken') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [JobLeaseToken] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'JobStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [JobStatus] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'MessageKind') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [MessageKind] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'MessageText') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [MessageText] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'NextAttemptAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [NextAttemptAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'ProviderMessageId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [ProviderMessageId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'ProviderStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [ProviderStatus] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'RecipientE164') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [RecipientE164] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'RequestId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [RequestId] uniqueidentifier NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'SessionId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [SessionId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'SourceId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [SourceId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'SourceKind') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [SourceKind] nvarchar(50) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'UpdatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [UpdatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'UpdatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [UpdatedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'UserMessage') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [UserMessage] nvarchar(max) NULL
-
---[TblWhatsAppOutboxAttachment]
-IF OBJECT_ID(N'dbo.TblWhatsAppOutboxAttachment', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppOutboxAttachment] (
-    [AttachmentId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AttachmentKind] bigint NULL DEFAULT 0,
-    [MediaBlobId] bigint NULL DEFAULT 0,
-    [MimeType] bigint NULL DEFAULT 0,
-    [OutboxId] bigint NULL DEFAULT 0,
-    [PurgedAtUtc] datetime NULL,
-    [RetainUntilUtc] datetime NULL,
-    [SafeFileName] nvarchar(250) NULL,
-    [Sha256] nvarchar(250) NULL,
-    [SizeBytes] bigint NULL DEFAULT 0,
-    [TemporaryBytes] varbinary(max) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'AttachmentKind') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [AttachmentKind] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'MediaBlobId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [MediaBlobId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'MimeType') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [MimeType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'OutboxId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [OutboxId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'PurgedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [PurgedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'RetainUntilUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [RetainUntilUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'SafeFileName') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [SafeFileName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'Sha256') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [Sha256] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'SizeBytes') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [SizeBytes] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'TemporaryBytes') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [TemporaryBytes] varbinary(max) NULL
-
---[TblWhatsAppOutboxEvent]
-IF OBJECT_ID(N'dbo.TblWhatsAppOutboxEvent', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppOutboxEvent] (
-    [EventId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AttemptNo] bigint NULL DEFAULT 0,
-    [CreatedUtc] datetime2 NULL,
-    [DeviceFingerprint] nvarchar(250) NULL,
-    [DiagnosticCode] nvarchar(250) NULL,
-    [NextStatus] nvarchar(250) NULL,
-    [OutboxId] bigint NULL DEFAULT 0,
-    [PreviousStatus] nvarchar(250) NULL,
-    [ProviderMessageId] bigint NULL DEFAULT 0,
-    [UserId] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'AttemptNo') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [AttemptNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'DeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [DeviceFingerprint] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'DiagnosticCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [DiagnosticCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'NextStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [NextStatus] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'OutboxId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [OutboxId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'PreviousStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [PreviousStatus] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'ProviderMessageId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [ProviderMessageId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'UserId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [UserId] bigint NULL DEFAULT 0
-
---[TblWhatsAppTemplate]
-IF OBJECT_ID(N'dbo.TblWhatsAppTemplate', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppTemplate] (
-    [TemplateId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [CreatedByUser] nvarchar(250) NULL,
-    [IsActive] bit NULL DEFAULT 0,
-    [TemplateBody] nvarchar(max) NULL,
-    [TemplateCode] nvarchar(250) NULL,
-    [TemplateName] nvarchar(250) NULL,
-    [UpdatedAtUtc] datetime NULL,
-    [UpdatedByUser] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppTemplate', N'CreatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppTemplate] ADD [CreatedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppTemplate', N'IsActive') IS NULL ALTER TABLE [dbo].[TblWhatsAppTemplate] ADD [IsActive] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppTemplate', N'TemplateBody') IS NULL ALTER TABLE [dbo].[TblWhatsAppTemplate] ADD [TemplateBody] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppTemplate', N'TemplateCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppTemplate] ADD [TemplateCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppTemplate', N'TemplateName') IS NULL ALTER TABLE [dbo].[TblWhatsAppTemplate] ADD [TemplateName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppTemplate', N'UpdatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppTemplate] ADD [UpdatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppTemplate', N'UpdatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppTemplate] ADD [UpdatedByUser] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlListPrice', N'WelvezoNaqlQema') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlListPrice] ADD [WelvezoNaqlQema] decimal(18,3) NULL DEFAULT 0
 
 --[TblWorkspaceGroupHomeSection]
 IF OBJECT_ID(N'dbo.TblWorkspaceGroupHomeSection', N'U') IS NULL CREATE TABLE [dbo].[TblWorkspaceGroupHomeSection] (
@@ -7962,7 +7708,7 @@ IF COL_LENGTH(N'dbo.TblSecurity', N'UserSarType') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblSecurity', N'UserSkipItemMelsavel') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [UserSkipItemMelsavel] bit NULL DEFAULT 0
 
 --[ViewTree]
-IF OBJECT_ID(N'dbo.ViewTree', N'V') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewTree] AS
+IF OBJECT_ID(N'dbo.ViewTree') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewTree] AS
 WITH Chain AS (
     SELECT t.TreeID AS LeafID, t.TreeID AS AncestorID, t.TreeParentID AS NextID, t.TreeLevel AS AncestorLevel, t.TreeName AS AncestorName, 0 AS Steps
     FROM dbo.TblTree t
@@ -7996,8 +7742,8 @@ FROM dbo.TblTree t JOIN Chain c ON c.LeafID = t.TreeID
 GROUP BY t.TreeID, t.TreeParentID, t.TreeNum, t.TreeNumDoted, t.TreeName, t.TreeType, t.TreeLevel, t.TreeGroup, t.HideTree, t.Del')
 
 --[ViewFatora]
-IF OBJECT_ID(N'dbo.ViewFatora', N'V') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewFatora] AS
-SELECT f.FatoraID, f.DocumentType, f.DocumentNo, f.DocumentDate, f.SheetID, f.TreeID, t.TreeName, f.StoreID, f.CurrID, f.BranchID,
+IF OBJECT_ID(N'dbo.ViewFatora') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewFatora] AS
+SELECT f.FatoraID, f.DocumentType, f.DocumentNo, f.DocumentDate, f.TreeID, t.TreeName, f.StoreID, f.CurrID, f.BranchID,
     f.TreeCostID, f.FatoraTotal, f.FatoraAlkhasm, f.FatoraAlsafy, f.FatoraAlmadfo, f.FatoraAlbaqy, f.Del, f.DocumentWait, f.SaveUser,
     h.IDNumber AS LineID, h.ItemID, ISNULL(h.ItemName, i.ItemName) AS ItemName, h.UnitID, h.Kmia AS Quantity, h.Sar AS Price,
     ISNULL(h.Kmia, 0) * ISNULL(h.Sar, 0) AS Total
@@ -8007,7 +7753,7 @@ LEFT JOIN dbo.TblItem i ON i.ItemID = h.ItemID
 LEFT JOIN dbo.TblTree t ON t.TreeID = f.TreeID')
 
 --[ViewAccountCardMembership]
-IF OBJECT_ID(N'dbo.ViewAccountCardMembership', N'V') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewAccountCardMembership] AS
+IF OBJECT_ID(N'dbo.ViewAccountCardMembership') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewAccountCardMembership] AS
 WITH Chain AS (
     SELECT t.TreeID AS LeafID, t.TreeID AS AncestorID, COALESCE(t.CardParentOverrideID, t.TreeParentID) AS NextID, t.TreeLevel AS AncestorLevel, 0 AS Steps
     FROM dbo.TblTree t
@@ -8022,16 +7768,17 @@ FROM Chain c
 WHERE c.AncestorLevel = 2')
 
 --[vw_AdmissionNo]
-IF OBJECT_ID(N'dbo.vw_AdmissionNo', N'V') IS NULL EXEC(N'CREATE VIEW [dbo].[vw_AdmissionNo] AS
+IF OBJECT_ID(N'dbo.vw_AdmissionNo') IS NULL EXEC(N'CREATE VIEW [dbo].[vw_AdmissionNo] AS
 SELECT e.EnterNo, e.SickNo, s.SickName, s.TreeID,
-    ISNULL((SELECT CONVERT(nvarchar(20), t.TreeNum) + N''-'' + t.TreeName FROM dbo.TblTree t WHERE t.TreeID = s.TreeID), N'''') AS TreeNameText,
+    ISNULL(CONVERT(nvarchar(20), t.TreeNum) + N''-'' + t.TreeName, N'''') AS TreeNameText,
     e.EnterDate, e.EiadaNo, e.DocNo
 FROM dbo.TblEwa e
 JOIN dbo.TblSick s ON s.SickNo = e.SickNo
+LEFT JOIN dbo.TblTree t ON t.TreeID = s.TreeID
 WHERE ISNULL(e.Del, 0) <> 1')
 
 --[sp_GetWaitUsingDrugsByAdmissionNo]
-IF OBJECT_ID(N'dbo.sp_GetWaitUsingDrugsByAdmissionNo', N'P') IS NULL EXEC(N'CREATE PROCEDURE [dbo].[sp_GetWaitUsingDrugsByAdmissionNo]
+IF OBJECT_ID(N'dbo.sp_GetWaitUsingDrugsByAdmissionNo') IS NULL EXEC(N'CREATE PROCEDURE [dbo].[sp_GetWaitUsingDrugsByAdmissionNo]
     @EnterNo bigint
 AS
 BEGIN
@@ -8058,3 +7805,11 @@ BEGIN
                             AND ISNULL(d.Del, 0) <> 1 AND ISNULL(f.Del, 0) <> 1)
     ORDER BY p.PrescriptionID DESC, v.IDNumber;
 END')
+
+--[UX_TblVelratoServiceJob_Active]
+IF NOT EXISTS (SELECT 1 FROM sys.indexes WHERE name = N'UX_TblVelratoServiceJob_Active' AND object_id = OBJECT_ID(N'dbo.TblVelratoServiceJob'))
+EXEC(N'IF NOT EXISTS (SELECT 1 FROM dbo.TblVelratoServiceJob WHERE State IN (''pending'', ''running'') AND Del = 0 GROUP BY Kind, ScopeKey HAVING COUNT(*) > 1) CREATE UNIQUE INDEX UX_TblVelratoServiceJob_Active ON dbo.TblVelratoServiceJob (Kind, ScopeKey) WHERE State IN (''pending'', ''running'') AND Del = 0')
+
+--[UX_TblKhedma_RoomChargeEnterNo]
+IF NOT EXISTS (SELECT 1 FROM sys.indexes WHERE name = N'UX_TblKhedma_RoomChargeEnterNo' AND object_id = OBJECT_ID(N'dbo.TblKhedma'))
+EXEC(N'IF NOT EXISTS (SELECT 1 FROM dbo.TblKhedma WHERE RoomChargeEnterNo IS NOT NULL GROUP BY RoomChargeEnterNo HAVING COUNT(*) > 1) CREATE UNIQUE INDEX UX_TblKhedma_RoomChargeEnterNo ON dbo.TblKhedma (RoomChargeEnterNo) WHERE RoomChargeEnterNo IS NOT NULL')
