@@ -21,8 +21,11 @@ Public Class ModuleScriptTests
             wizard.Controls.Find("TXT_DATABASE", True).Single().Text = database
             CType(wizard.Controls.Find("SystemType", True).Single(), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 0
             CType(wizard.Controls.Find("NextButton", True).Single(), Windows.Forms.Button).PerformClick()
-            Noting(wizard, Sub() CType(wizard.Controls.Find("FinishButton", True).Single(), Windows.Forms.Button).PerformClick())
-            Assert.False(wizard.Visible, wizard.Controls.Find("StatusLabel", True).Single().Text)
+            For Each field In {"Txt_UserName", "TXT_PASS", "TxtPassConfirm"}
+                wizard.Controls.Find(field, True).Single().Text = If(field = "Txt_UserName", "admin", "Telva.Local1")
+            Next
+            Dim opened = Noting(wizard, Sub() CType(wizard.Controls.Find("FinishButton", True).Single(), Windows.Forms.Button).PerformClick())
+            Assert.False(wizard.Visible, wizard.Controls.Find("StatusLabel", True).Single().Text & " | " & String.Join(" | ", opened))
         End Using
         Return "Data Source=127.0.0.1;User ID=sa;Password=Telva.Local1;Initial Catalog=" & database
     End Function
