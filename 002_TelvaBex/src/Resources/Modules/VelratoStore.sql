@@ -200,16 +200,16 @@ CREATE OR ALTER PROCEDURE sila_store.v1_quote @ItemID int, @ExternalUserID nvarc
 AS
 BEGIN
     SET NOCOUNT ON;
-    DECLARE @account int, @group int, @mode int;
+    DECLARE @account int, @group nvarchar(200), @mode int;
     IF @ExternalUserID IS NOT NULL
-        SELECT @account = t.TreeID, @group = t.TreeGroup
+        SELECT @account = t.TreeID, @group = CONVERT(nvarchar(200), t.TreeGroup)
         FROM sila_store.Customer m JOIN dbo.TblTree t ON t.TreeID = m.TreeID
         WHERE m.ExternalUserID = @ExternalUserID AND m.Enabled = 1 AND ISNULL(t.Del, 0) = 0;
     IF @account IS NOT NULL
     BEGIN
         SELECT @mode = PriceMode FROM sila_store.PricePolicy WHERE PolicyKind = N'account' AND PolicyKey = CONVERT(nvarchar(200), @account);
         IF @mode IS NULL
-            SELECT @mode = PriceMode FROM sila_store.PricePolicy WHERE PolicyKind = N'group' AND PolicyKey = CONVERT(nvarchar(200), @group);
+            SELECT @mode = PriceMode FROM sila_store.PricePolicy WHERE PolicyKind = N'group' AND PolicyKey = @group;
         IF @mode IS NULL
             SELECT @mode = ISNULL(p.MemberPrice, s.MemberPrice) FROM sila_store.Product p JOIN sila_store.Settings s ON s.Id = 1 WHERE p.ItemID = @ItemID;
     END
