@@ -65,8 +65,9 @@ namespace SqlServerStandIn.Translation
         /// written as untyped literals so that they take that one's type (0 beside a bit column is false, beside text '0').</summary>
         List<string> Results(IList<ScalarExpression> results)
         {
-            var typed = results.Any(r => r != null && !(r is Literal) && !IsNumberLiteral(r));
-            return results.Select(r => typed && IsNumberLiteral(r) ? Lit(NumberText(r)) : Expr(r)).ToList();
+            var typed = results.Any(r => r != null && !(r is Literal) && !IsNumberLiteral(r) && !IsParam(r));
+            var quote = typed || results.Any(IsParam);
+            return results.Select(r => quote && IsNumberLiteral(r) ? Lit(NumberText(r)) : Expr(r, typed && IsParam(r))).ToList();
         }
 
         static string NumberText(ScalarExpression e) => e switch
@@ -109,8 +110,15 @@ namespace SqlServerStandIn.Translation
         string Column(ColumnReferenceExpression c)
         {
             var ids = c.MultiPartIdentifier?.Identifiers ?? (IList<Identifier>)new List<Identifier>();
-            if (inOutput && ids.Count == 2 && (ids[0].Value.Equals("inserted", StringComparison.OrdinalIgnoreCase) || ids[0].Value.Equals("deleted", StringComparison.OrdinalIgnoreCase)))
+            if (inOutput && (ids.Count == 2 || ids.Count == 1 && c.ColumnType == ColumnType.Wildcard)
+                && (ids[0].Value.Equals("inserted", StringComparison.OrdinalIgnoreCase) || ids[0].Value.Equals("deleted", StringComparison.OrdinalIgnoreCase)))
+            {
+                // RETURNING sees the target row: named by the target, where FROM tables may have columns of the same name.
+                if (outputQualifier != null)
+                    return c.ColumnType == ColumnType.Wildcard ? outputQualifier + ".*" : outputQualifier + "." + Q(ids[1].Value);
+                if (c.ColumnType == ColumnType.Wildcard) return "*";
                 ids = ids.Skip(1).ToList();
+            }
             switch (c.ColumnType)
             {
                 case ColumnType.Wildcard:

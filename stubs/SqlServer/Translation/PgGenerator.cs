@@ -140,6 +140,8 @@ namespace SqlServerStandIn.Translation
         public readonly PgCommand Cmd = new PgCommand();
         /// <summary>Inside OUTPUT: INSERTED./DELETED. qualifiers are dropped (RETURNING sees the row).</summary>
         bool inOutput;
+        /// <summary>The name RETURNING gives the target row by (its alias or table name).</summary>
+        string outputQualifier;
 
         public Gen(TranslationContext c) { ctx = c ?? new TranslationContext(); }
 
@@ -201,10 +203,26 @@ namespace SqlServerStandIn.Translation
             if (!ctx.Variables.TryGetValue(name, out var type))
                 throw new UnsupportedSqlException(137, name, "Must declare the scalar variable \"" + name + "\".");
             var m = TypeMap.FromText(type);
+            var cast = m.IsString ? (bare ? "" : "::citext") : null;
+            // The same variable in the same form is one $n (so that GROUP BY f(@v) matches SELECT f(@v)); a bare
+            // one gets its own, typed by its own context.
+            var key = name.ToLowerInvariant() + "|" + (cast ?? m.PgCast);
+            if (!(m.IsString && bare) && paramSlots.TryGetValue(key, out var slot)) return slot;
             Cmd.Parameters.Add(name);
             var n = "$" + Cmd.Parameters.Count;
-            if (m.IsString) return bare ? n : n + "::citext";
-            return "CAST(" + n + " AS " + m.PgCast + ")";
+            var text = cast != null ? n + cast : "CAST(" + n + " AS " + m.PgCast + ")";
+            if (!(m.IsString && bare)) paramSlots[key] = text;
+            return text;
+        }
+
+        readonly Dictionary<string, string> paramSlots = new Dictionary<string, string>();
+
+        /// <summary>Forgets the parameters from the (saved+1)-th on (text written while trying and dropped).</summary>
+        void DropParams(int saved)
+        {
+            Cmd.Parameters.RemoveRange(saved, Cmd.Parameters.Count - saved);
+            foreach (var k in paramSlots.Where(kv => int.Parse(System.Text.RegularExpressions.Regex.Match(kv.Value, @"\$(\d+)").Groups[1].Value) > saved).Select(kv => kv.Key).ToList())
+                paramSlots.Remove(k);
         }
 
         string GlobalParam(string name, string pgType)

@@ -55,13 +55,20 @@ namespace SqlServerStandIn.Translation
                         BinaryQueryExpressionType.Except => " EXCEPT ",
                         _ => " INTERSECT "
                     };
-                    body = Query(b.FirstQueryExpression) + op + (b.All ? "ALL " : "") + Query(b.SecondQueryExpression);
+                    body = Branch(b.FirstQueryExpression) + op + (b.All ? "ALL " : "") + Branch(b.SecondQueryExpression);
                     break;
                 case QueryParenthesisExpression p: body = "(" + Query(p.QueryExpression) + ")"; break;
                 default: throw Unsupported(q);
             }
             if (q is QuerySpecification spec && spec.ForClause is XmlForClause) return body;
             return body + OrderAndLimit(q);
+        }
+
+        /// <summary>A branch of UNION / EXCEPT / INTERSECT: in parentheses where it has its own TOP or ORDER BY.</summary>
+        string Branch(QueryExpression q)
+        {
+            var sql = Query(q);
+            return q is QuerySpecification s && (s.TopRowFilter != null || s.OrderByClause != null || s.OffsetClause != null) ? "(" + sql + ")" : sql;
         }
 
         string OrderAndLimit(QueryExpression q)
@@ -71,8 +78,8 @@ namespace SqlServerStandIn.Translation
             if (q.OrderByClause != null) sb += " " + OrderBy(q.OrderByClause);
             if (q.OffsetClause != null)
             {
-                sb += " OFFSET " + Expr(q.OffsetClause.OffsetExpression);
-                if (q.OffsetClause.FetchExpression != null) sb += " LIMIT " + Expr(q.OffsetClause.FetchExpression);
+                sb += " OFFSET " + Expr(q.OffsetClause.OffsetExpression, true);
+                if (q.OffsetClause.FetchExpression != null) sb += " LIMIT " + Expr(q.OffsetClause.FetchExpression, true);
             }
             if (top != null) sb += Top(top, q.OrderByClause != null);
             return sb;
@@ -80,7 +87,7 @@ namespace SqlServerStandIn.Translation
 
         string Top(TopRowFilter top, bool ordered)
         {
-            var n = Expr(top.Expression);
+            var n = Expr(top.Expression, true);
             if (top.Percent)
             {
                 if (top.Expression is IntegerLiteral { Value: "100" } || top.Expression is ParenthesisExpression { Expression: IntegerLiteral { Value: "100" } }) return "";
@@ -150,6 +157,9 @@ namespace SqlServerStandIn.Translation
                 case SelectScalarExpression s:
                     var x = Expr(s.Expression, bare);
                     return s.ColumnName != null ? x + " AS " + Q(s.ColumnName.Value) : x;
+                case SelectStarExpression star when inOutput && star.Qualifier?.Identifiers.Count == 1
+                        && (star.Qualifier.Identifiers[0].Value.Equals("inserted", StringComparison.OrdinalIgnoreCase) || star.Qualifier.Identifiers[0].Value.Equals("deleted", StringComparison.OrdinalIgnoreCase)):
+                    return outputQualifier != null ? outputQualifier + ".*" : "*";
                 case SelectStarExpression star:
                     return star.Qualifier == null ? "*" : string.Join(".", star.Qualifier.Identifiers.Select(i => Q(i.Value))) + ".*";
                 case SelectSetVariable v:

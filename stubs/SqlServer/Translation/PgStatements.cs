@@ -115,6 +115,7 @@ namespace SqlServerStandIn.Translation
                     break;
                 default: throw Unsupported(i.InsertSource, "INSERT … EXEC");
             }
+            outputQualifier = TableName(i.Target);
             var ret = Returning(i.OutputClause, i.OutputIntoClause, out var pre, out var post);
             return Ctes(st.WithCtesAndXmlNamespaces) + pre + sql + ret + post;
         }
@@ -234,7 +235,7 @@ namespace SqlServerStandIn.Translation
             catch (InvalidOperationException)
             {
                 // Parameters named while trying are dropped with the text.
-                Cmd.Parameters.RemoveRange(saved, Cmd.Parameters.Count - saved);
+                DropParams(saved);
                 cs.Clear();
                 return false;
             }
@@ -267,6 +268,7 @@ namespace SqlServerStandIn.Translation
             {
                 // The target stands in the FROM clause on the inner side of its joins: PostgreSQL's UPDATE … FROM the other tables.
                 var alias = found.Alias != null ? " AS " + Q(found.Alias.Value) : "";
+                outputQualifier = found.Alias != null ? Q(found.Alias.Value) : Obj(found.SchemaObject);
                 sql = "UPDATE " + Obj(found.SchemaObject) + alias + " SET " + Assignments(u.SetClauses, out _, out _);
                 var where = conds.ToList();
                 if (u.WhereClause != null) where.Add("(" + Bool(u.WhereClause.SearchCondition) + ")");
@@ -280,6 +282,7 @@ namespace SqlServerStandIn.Translation
                 // (values that read no column are set directly, so that their parameters take the column's type).
                 var table = Obj(found.SchemaObject);
                 var alias = found.Alias != null ? Q(found.Alias.Value) : Q(found.SchemaObject.BaseIdentifier.Value);
+                outputQualifier = "\"__target\"";
                 var direct = u.SetClauses.Where(c => c is AssignmentSetClause a && a.Variable == null && a.AssignmentKind == AssignmentKind.Equals && !ReadsColumns(a.NewValue)).ToList();
                 var joined = u.SetClauses.Except(direct).ToList();
                 var sets = new List<string>();
@@ -298,7 +301,15 @@ namespace SqlServerStandIn.Translation
             else
             {
                 var target = TableName(u.Target) + (u.Target is NamedTableReference n && n.Alias != null ? " AS " + Q(n.Alias.Value) : "");
-                sql = "UPDATE " + target + " SET " + Assignments(u.SetClauses, out _, out _);
+                outputQualifier = u.Target is NamedTableReference n2 && n2.Alias != null ? Q(n2.Alias.Value) : TableName(u.Target);
+                var sets = Assignments(u.SetClauses, out var setCols, out _);
+                if (setCols.Count == 0)
+                {
+                    // only SET @v = expr: the variables read the rows the UPDATE would touch
+                    if (u.OutputClause != null || u.OutputIntoClause != null) throw Unsupported(u, "UPDATE without columns");
+                    return ctes + "SELECT " + string.Join(", ", varReturns) + " FROM " + target + FromWhere(null, u.WhereClause);
+                }
+                sql = "UPDATE " + target + " SET " + sets;
                 if (u.TopRowFilter != null)
                     sql += " WHERE ctid IN (SELECT ctid FROM " + TableName(u.Target) + FromWhere(null, u.WhereClause) + Top(u.TopRowFilter, false) + ")";
                 else
@@ -326,11 +337,13 @@ namespace SqlServerStandIn.Translation
             if (found != null)
             {
                 var alias = found.Alias != null ? Q(found.Alias.Value) : Q(found.SchemaObject.BaseIdentifier.Value);
+                outputQualifier = "\"__target\"";
                 sql = "DELETE FROM " + Obj(found.SchemaObject) + " AS \"__target\" WHERE \"__target\".ctid IN (SELECT " + alias + ".ctid" + FromWhere(d.FromClause, d.WhereClause) + limit + ")";
             }
             else
             {
                 sql = "DELETE FROM " + TableName(d.Target);
+                outputQualifier = TableName(d.Target);
                 if (d.TopRowFilter != null)
                     sql += " WHERE ctid IN (SELECT ctid FROM " + TableName(d.Target) + FromWhere(null, d.WhereClause) + limit + ")";
                 else
