@@ -125,7 +125,20 @@ namespace SqlServerStandIn.Translation
             var table = Obj(at.SchemaObjectName);
             var after = new List<string>();
             var items = new List<string>();
-            foreach (var c in at.Definition.ColumnDefinitions) items.Add(Column(c, table, after, true));
+            foreach (var c in at.Definition.ColumnDefinitions)
+            {
+                if (c.DataType == null && c.ComputedColumnExpression != null)
+                {
+                    // a computed column: its type is read from a probe view of its expression over the table
+                    var expr = Expr(c.ComputedColumnExpression);
+                    after.Add("DO $cc$ DECLARE t text; BEGIN DROP VIEW IF EXISTS pg_temp.\"__cc_probe\"; CREATE TEMP VIEW \"__cc_probe\" AS SELECT " + expr + " AS \"v\" FROM " + table + ";"
+                        + " SELECT format_type(atttypid, atttypmod) INTO t FROM pg_attribute WHERE attrelid = 'pg_temp.__cc_probe'::regclass AND attname = 'v'; DROP VIEW pg_temp.\"__cc_probe\";"
+                        + " EXECUTE format('ALTER TABLE " + table.Replace("'", "''") + " ADD COLUMN " + Q(c.ColumnIdentifier.Value).Replace("'", "''") + " %s GENERATED ALWAYS AS (%s) STORED', t, " + Lit(expr) + "); END $cc$");
+                    after.Add("COMMENT ON COLUMN " + table + "." + Q(c.ColumnIdentifier.Value) + " IS " + Lit(c.ColumnIdentifier.Value + "\t"));
+                    continue;
+                }
+                items.Add(Column(c, table, after, true));
+            }
             foreach (var k in at.Definition.TableConstraints)
             {
                 var s = Constraint(k, table, after);
@@ -149,7 +162,7 @@ namespace SqlServerStandIn.Translation
                 case AlterTableAlterColumnOption.Null:
                 case AlterTableAlterColumnOption.NotNull:
                     break;
-                default: return "SELECT 1 WHERE false";
+                default: return "";
             }
             if (ac.DataType == null) throw Unsupported(ac, "ALTER COLUMN");
             var t = TypeMap.From(ac.DataType);

@@ -408,6 +408,10 @@ namespace SqlServerStandIn.Translation
                 case "GREATEST": return "GREATEST(" + All() + ")";
                 case "LEAST": return "LEAST(" + All() + ")";
                 case "COMPRESS": return A(0);
+                case "OBJECT_DEFINITION": return "(SELECT \"definition\" FROM sys.sql_modules WHERE \"object_id\" = " + A(0) + ")";
+                case "SESSIONPROPERTY": return "CASE WHEN upper(CAST(" + A(0) + " AS text)) IN ('ANSI_NULLS', 'ANSI_PADDING', 'ANSI_WARNINGS', 'ARITHABORT', 'CONCAT_NULL_YIELDS_NULL', 'QUOTED_IDENTIFIER') THEN 1 ELSE 0 END";
+                case "FULLTEXTSERVICEPROPERTY": return "0";
+                case "FILEPROPERTY": return "(SELECT \"size\" FROM sys.database_files WHERE \"name\" = " + A(0) + ")";
                 case "CRYPT_GEN_RANDOM": return "tsql.crypt_gen_random(" + A(0) + ")";
                 case "DATABASE_PRINCIPAL_ID": return "tsql.database_principal_id(" + (args.Count > 0 ? A(0) : "NULL") + ")";
                 case "HASHBYTES": return "tsql.hashbytes(" + A(0) + ", " + A(1) + ")";

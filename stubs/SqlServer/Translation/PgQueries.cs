@@ -162,6 +162,13 @@ namespace SqlServerStandIn.Translation
                     return outputQualifier != null ? outputQualifier + ".*" : "*";
                 case SelectStarExpression star:
                     return star.Qualifier == null ? "*" : string.Join(".", star.Qualifier.Identifiers.Select(i => Q(i.Value))) + ".*";
+                case SelectSetVariable v when v.AssignmentKind == AssignmentKind.AddEquals && locals == null:
+                {
+                    // SELECT @s += x FROM …: adds every row's x (text is joined in row order)
+                    Cmd.AssignVariables.Add(v.Variable.Name);
+                    var isText = ctx.Variables.TryGetValue(v.Variable.Name, out var vt) && TypeMap.FromText(vt).IsString;
+                    return Param(v.Variable.Name, false) + " + " + (isText ? "CAST(coalesce(string_agg(CAST(" + Expr(v.Expression) + " AS text), ''), '') AS citext)" : "coalesce(sum(" + Expr(v.Expression) + "), 0)");
+                }
                 case SelectSetVariable v:
                     if (v.AssignmentKind != AssignmentKind.Equals) throw Unsupported(v, "SELECT @v " + v.AssignmentKind);
                     Cmd.AssignVariables.Add(v.Variable.Name);

@@ -18,7 +18,7 @@ namespace SqlServerStandIn.Translation
                 case AlterTableAddTableElementStatement at: return AlterAdd(at);
                 case AlterTableAlterColumnStatement ac: return AlterColumn(ac);
                 case AlterTableDropTableElementStatement ad: return AlterDrop(ad);
-                case AlterTableConstraintModificationStatement: return "SELECT 1 WHERE false";
+                case AlterTableConstraintModificationStatement: return "";
                 case DropTableStatement dt:
                     return "DROP TABLE " + (dt.IsIfExists ? "IF EXISTS " : "") + string.Join(", ", dt.Objects.Select(Obj));
                 case TruncateTableStatement tt: return "TRUNCATE TABLE " + Obj(tt.TableName) + " RESTART IDENTITY";
@@ -31,7 +31,7 @@ namespace SqlServerStandIn.Translation
                 case CreateSchemaStatement cs: return "CREATE SCHEMA " + Q(cs.Name.Value);
                 case DropSchemaStatement ds: return "DROP SCHEMA " + (ds.IsIfExists ? "IF EXISTS " : "") + Q(ds.Schema.BaseIdentifier.Value);
                 case SetIdentityInsertStatement si:
-                    return si.IsOn ? "SELECT 1 WHERE false" : "SELECT tsql.reseed_identity(" + Lit(NameText(si.Table)) + ")";
+                    return si.IsOn ? "" : "SELECT tsql.reseed_identity(" + Lit(NameText(si.Table)) + ")";
                 case DeclareTableVariableStatement dtv:
                     var name = Q(dtv.Body.VariableName.Value);
                     return "DROP TABLE IF EXISTS pg_temp." + name + "; CREATE TEMP TABLE " + name + " (" + TableElements(dtv.Body.Definition, name, out _) + ")";
@@ -44,7 +44,8 @@ namespace SqlServerStandIn.Translation
                 case DropFunctionStatement df: return "DROP FUNCTION " + (df.IsIfExists ? "IF EXISTS " : "") + string.Join(", ", df.Objects.Select(Obj));
                 // Permissions and principals: the login is a superuser of its own cluster; nothing to do.
                 case SecurityStatement: case RoleStatement: case UserStatement: case AlterAuthorizationStatement:
-                    return "SELECT 1 WHERE false";
+                case SetCommandStatement: case CheckpointStatement:
+                    return "";
                 case CreateSequenceStatement seq: return "CREATE SEQUENCE " + Obj(seq.Name);
             }
             throw Unsupported(s);
