@@ -59,6 +59,9 @@ Public Class FrmConnectServer
                                              My.Settings.name_sa = SilaSettingsStore.CleanXml(LoginName.Text.Trim())
                                              My.Settings.pas_sa = SilaSettingsStore.CleanXml(LoginPassword.Text)
                                              My.Settings.Company_db = SilaSettingsStore.CleanXml(CompanyDb.Text.Trim())
+                                             ' The server connection (no catalog) that the new company wizard opens.
+                                             My.Settings.serverCn = SilaStartupConnectionDefaults.BuildServerConnectionString(New SilaStartupConnectionProfile(My.Settings.server_name, My.Settings.name_sa, My.Settings.pas_sa, My.Settings.Company_db, False))
+                                             My.Settings.CnServer = My.Settings.serverCn
                                          End Sub)
         DialogResult = DialogResult.OK
         Close()
