@@ -335,12 +335,14 @@ namespace SqlServerStandIn
             {
                 using var rd = cmd.ExecuteReader(browse ? System.Data.CommandBehavior.KeyInfo : System.Data.CommandBehavior.Default);
                 var result = new PgResult();
+                List<(long Table, int Attribute)> sources = null;
                 do
                 {
                     if (rd.FieldCount == 0) continue;
                     result = new PgResult { Columns = new List<Column>() };
                     for (int i = 0; i < rd.FieldCount; i++)
                         result.Columns.Add(new Column { Name = names != null && i < names.Count ? names[i] : rd.GetName(i) == "?column?" ? "" : rd.GetName(i) });
+                    sources = names == null ? rd.GetColumnSchema().Select(d => ((long)d.TableOID, (int)(d.ColumnAttributeNumber ?? 0))).ToList() : null;
                     while (rd.Read())
                     {
                         var row = new object[rd.FieldCount];
@@ -357,10 +359,23 @@ namespace SqlServerStandIn
                             }
                 } while (rd.NextResult());
                 result.Affected = rd.RecordsAffected >= 0 ? rd.RecordsAffected : result.Rows.Count;
+                rd.Close();
+                if (sources != null && sources.Any(x => x.Table != 0)) DeclaredNames(c, result, sources);
                 return result;
             }
             catch (PostgresException e) { throw Errors.From(e, sql); }
             catch (InvalidOperationException e) when (c.State != System.Data.ConnectionState.Open) { throw new SqlError(10054, "A transport-level error has occurred: " + e.Message, 20); }
+        }
+
+        /// <summary>Table columns of a SELECT * answer with the names the table declared them with (kept in their comments).</summary>
+        static void DeclaredNames(NpgsqlConnection c, PgResult result, List<(long Table, int Attribute)> sources)
+        {
+            using var cmd = new NpgsqlCommand("SELECT split_part(col_description(x.t::oid, x.a), E'\\t', 1) FROM unnest($1::bigint[], $2::int[]) WITH ORDINALITY AS x(t, a, n) ORDER BY x.n", c);
+            cmd.Parameters.Add(new NpgsqlParameter { Value = sources.Select(x => x.Table).ToArray() });
+            cmd.Parameters.Add(new NpgsqlParameter { Value = sources.Select(x => x.Attribute).ToArray() });
+            using var rd = cmd.ExecuteReader();
+            for (int i = 0; rd.Read() && i < result.Columns.Count; i++)
+                if (!rd.IsDBNull(0) && rd.GetString(0).Equals(result.Columns[i].Name, StringComparison.OrdinalIgnoreCase)) result.Columns[i].Name = rd.GetString(0);
         }
 
         static object ReadValue(NpgsqlDataReader rd, int i)

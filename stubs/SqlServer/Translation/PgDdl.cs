@@ -183,7 +183,7 @@ namespace SqlServerStandIn.Translation
         string IndexSql(Identifier name, string table, bool unique, IEnumerable<string> cols, string tail)
         {
             var bare = table.Substring(table.LastIndexOf('.') + 1).Trim('"');
-            var ix = name != null ? Q(bare + "$" + name.Value) : "";
+            var ix = name != null ? Q(IndexKey(bare, name.Value)) : "";
             return "CREATE " + (unique ? "UNIQUE " : "") + "INDEX " + ix + " ON " + table + " (" + string.Join(", ", cols) + ")" + (tail ?? "");
         }
 
@@ -192,7 +192,16 @@ namespace SqlServerStandIn.Translation
             var t = Obj(table);
             var dot = t.LastIndexOf("\".\"", StringComparison.Ordinal);
             var schema = dot >= 0 ? t.Substring(0, dot + 1) + "." : "";
-            return schema + Q(table.BaseIdentifier.Value + "$" + index);
+            return schema + Q(IndexKey(table.BaseIdentifier.Value, index));
+        }
+
+        /// <summary>table$index; where that passes PostgreSQL's 63 bytes, a hash of the table stands for it, so that the index's own name (what sys.indexes reads after the $) stays whole.</summary>
+        static string IndexKey(string table, string index)
+        {
+            var key = table + "$" + index;
+            if (System.Text.Encoding.UTF8.GetByteCount(key) <= 63) return key;
+            var hash = System.Security.Cryptography.MD5.HashData(System.Text.Encoding.UTF8.GetBytes(table.ToLowerInvariant()));
+            return Convert.ToHexString(hash, 0, 4).ToLowerInvariant() + "$" + index;
         }
 
         string CreateIndex(CreateIndexStatement ci)

@@ -77,6 +77,13 @@ BEGIN
       EXECUTE format('CREATE CAST (citext AS %s) WITH INOUT AS ASSIGNMENT', t);
     END IF;
   END LOOP;
+  -- bit converts to every number type as SQL Server converts it (PostgreSQL has boolean -> integer only)
+  FOREACH t IN ARRAY ARRAY['bigint', 'smallint', 'numeric', 'double precision', 'real'] LOOP
+    EXECUTE format('CREATE OR REPLACE FUNCTION tsql.bit_to_%s(boolean) RETURNS %s LANGUAGE sql IMMUTABLE AS %L', replace(t, ' ', '_'), t, format('SELECT $1::integer::%s', t));
+    IF NOT EXISTS (SELECT 1 FROM pg_cast WHERE castsource = 'boolean'::regtype AND casttarget = t::regtype) THEN
+      EXECUTE format('CREATE CAST (boolean AS %s) WITH FUNCTION tsql.bit_to_%s(boolean)', t, replace(t, ' ', '_'));
+    END IF;
+  END LOOP;
 END $$;
 
 -- built-in functions
@@ -596,7 +603,7 @@ CREATE OR REPLACE VIEW sys.check_constraints AS
 CREATE OR REPLACE VIEW sys.default_constraints AS
   SELECT ('DF_' || c.relname || '_' || a.attname)::citext AS name, d.oid::int AS object_id, tsql.sid(c.relnamespace) AS schema_id,
          c.oid::int AS parent_object_id, 'D'::citext AS type, 'DEFAULT_CONSTRAINT'::citext AS type_desc, a.attnum::int AS parent_column_id,
-         ('(' || pg_get_expr(d.adbin, d.adrelid) || ')')::citext AS definition, false AS is_system_named
+         ('(' || replace(pg_get_expr(d.adbin, d.adrelid), 'gen_random_uuid()', 'newid()') || ')')::citext AS definition, false AS is_system_named
     FROM pg_attrdef d JOIN pg_class c ON c.oid = d.adrelid JOIN pg_attribute a ON a.attrelid = d.adrelid AND a.attnum = d.adnum;
 CREATE OR REPLACE VIEW sys.triggers AS
   SELECT t.tgname::citext AS name, t.oid::int AS object_id, 1::smallint AS parent_class, t.tgrelid::int AS parent_id, 'TR'::citext AS type,
