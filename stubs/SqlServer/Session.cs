@@ -426,6 +426,7 @@ namespace SqlServerStandIn
             DateTimeOffset o => new NpgsqlParameter { Value = o.ToUniversalTime() },
             TimeSpan t => new NpgsqlParameter { Value = t, NpgsqlDbType = NpgsqlDbType.Time },
             byte b => new NpgsqlParameter { Value = (short)b },
+            string t => new NpgsqlParameter { Value = t, DataTypeName = "citext" }, // compares as text does under Arabic_CI_AS
             _ => new NpgsqlParameter { Value = v }
         };
 

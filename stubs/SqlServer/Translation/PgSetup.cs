@@ -563,7 +563,7 @@ CREATE OR REPLACE VIEW sys.identity_columns AS
          (SELECT s.last_value FROM pg_sequences s WHERE format('%I.%I', s.schemaname, s.sequencename) = pg_get_serial_sequence(c.object_id::oid::regclass::text, a.attname)
              OR s.sequencename = pg_get_serial_sequence(c.object_id::oid::regclass::text, a.attname))::numeric AS last_value
     FROM sys.columns c JOIN pg_attribute a ON a.attrelid = c.object_id::oid AND a.attnum = c.column_id WHERE c.is_identity;
-CREATE OR REPLACE VIEW sys.computed_columns AS SELECT c.*, NULL::citext AS definition, false AS is_persisted FROM sys.columns c WHERE c.is_computed;
+CREATE OR REPLACE VIEW sys.computed_columns AS SELECT c.*, nullif(split_part(col_description(c.object_id::oid, c.column_id), E'\t', 3), '')::citext AS definition, true AS is_persisted FROM sys.columns c WHERE c.is_computed;
 CREATE OR REPLACE VIEW sys.indexes AS
   SELECT i.indrelid::int AS object_id,
          (CASE WHEN strpos(x.relname, '$') > 0 THEN substr(x.relname, strpos(x.relname, '$') + 1) ELSE x.relname END)::citext AS name,
