@@ -252,7 +252,9 @@ namespace SqlServerStandIn.Translation
             var name = Obj(v.SchemaObjectName);
             var cols = v.Columns.Count > 0 ? " (" + string.Join(", ", v.Columns.Select(i => Q(i.Value))) + ")" : "";
             var body = Ctes(v.SelectStatement.WithCtesAndXmlNamespaces) + Query(v.SelectStatement.QueryExpression);
-            return (replace ? "DROP VIEW IF EXISTS " + name + "; " : "") + "CREATE VIEW " + name + cols + " AS " + body;
+            var text = string.Concat(Enumerable.Range(v.FirstTokenIndex, v.LastTokenIndex - v.FirstTokenIndex + 1).Select(i => v.ScriptTokenStream[i].Text));
+            return (replace ? "DROP VIEW IF EXISTS " + name + "; " : "") + "CREATE VIEW " + name + cols + " AS " + body
+                + "; INSERT INTO tsql.view_text VALUES (to_regclass(" + Lit(name) + ")::oid, " + Lit(text) + ") ON CONFLICT (oid) DO UPDATE SET definition = EXCLUDED.definition";
         }
     }
 }

@@ -333,6 +333,8 @@ CREATE TABLE IF NOT EXISTS tsql.modules (
 CREATE TABLE IF NOT EXISTS tsql.extended_properties (
   class integer NOT NULL DEFAULT 1, major_id integer NOT NULL, minor_id integer NOT NULL DEFAULT 0, name citext NOT NULL, value text,
   PRIMARY KEY (class, major_id, minor_id, name));
+-- a view's T-SQL text as written (sys.sql_modules)
+CREATE TABLE IF NOT EXISTS tsql.view_text (oid oid PRIMARY KEY, definition text);
 CREATE TABLE IF NOT EXISTS tsql.session_context (pid integer NOT NULL, key citext NOT NULL, value text, PRIMARY KEY (pid, key));
 
 CREATE OR REPLACE FUNCTION tsql.object_id(text, text DEFAULT NULL) RETURNS integer LANGUAGE plpgsql STABLE AS $f$
@@ -526,7 +528,7 @@ CREATE OR REPLACE VIEW sys.procedures AS
 CREATE OR REPLACE VIEW sys.sql_modules AS
   SELECT m.object_id, m.definition::citext AS definition, true AS uses_ansi_nulls, true AS uses_quoted_identifier FROM tsql.modules m
   UNION ALL
-  SELECT c.oid::int, ('CREATE VIEW ' || c.relname || ' AS ' || pg_get_viewdef(c.oid))::citext, true, true FROM pg_class c WHERE c.relkind = 'v'
+  SELECT c.oid::int, coalesce((SELECT t.definition FROM tsql.view_text t WHERE t.oid = c.oid), 'CREATE VIEW ' || c.relname || ' AS ' || pg_get_viewdef(c.oid))::citext, true, true FROM pg_class c WHERE c.relkind = 'v'
      AND c.relnamespace NOT IN (SELECT oid FROM pg_namespace WHERE nspname IN ('pg_catalog', 'information_schema', 'sys', 'tsql', 'tsql_information_schema'));
 CREATE OR REPLACE VIEW sys.types AS
   SELECT v.name::citext AS name, v.id::smallint AS system_type_id, v.id AS user_type_id, 4 AS schema_id, NULL::integer AS principal_id,
