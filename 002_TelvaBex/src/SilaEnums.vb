@@ -985,8 +985,9 @@ AlreadyApplied = 1
 DeferredForSessions = 2
 Failed = 3
 DeferredPackageValidation = 4
-Updated
-Migrated
+' A successful update, and a new company's final schema, are Succeeded (the sign-in reads Succeeded; the startup decision reads Updated).
+Updated = Succeeded
+Migrated = Succeeded
 End Enum
 
 Public Enum SilaItemIdentifierResolutionStatus
