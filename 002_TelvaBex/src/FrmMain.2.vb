@@ -14,6 +14,9 @@ Partial Public Class FrmMain
             _connectionHealthItem = New BarStaticItem With {.Caption = "● ○ ○  جارٍ فحص الاتصال"}
             RibbonControl1.Items.Add(_connectionHealthItem)
             _cloudTrialItem = New BarStaticItem
+            ' The cloud switch and activation items are made here with the trial item (their handlers follow).
+            _cloudActivateItem = New BarButtonItem With {.Caption = "تفعيل"}
+            _cloudSwitchItem = New BarButtonItem With {.Caption = "تبديل الشركة"}
             RibbonControl1.Items.AddRange({_cloudTrialItem, _cloudActivateItem, _cloudSwitchItem})
             RibbonStatusBar1.ItemLinks.Add(_cloudTrialItem)
             RibbonStatusBar1.ItemLinks.Add(_cloudActivateItem)

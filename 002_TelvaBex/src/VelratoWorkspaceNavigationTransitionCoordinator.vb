@@ -35,7 +35,7 @@ Public NotInheritable Class VelratoWorkspaceNavigationTransitionCoordinator
             If _suppressRedraw AndAlso
                _owner.IsHandleCreated AndAlso
                _owner.Visible AndAlso
-               IsWindowVisible(_owner.Handle) Then
+               WindowOnScreen(_owner.Handle) Then
                 Try
                     _suppressedHandle = _owner.Handle
                     ' WM_SETREDRAW with wParam 0 stops the window painting until it is turned
@@ -155,6 +155,17 @@ Public NotInheritable Class VelratoWorkspaceNavigationTransitionCoordinator
                                         ByVal message As Integer,
                                         ByVal wParam As IntPtr,
                                         ByVal lParam As IntPtr) As IntPtr
+    End Function
+
+    ''' <summary>IsWindowVisible; False where user32 is not there (Mono), so redraw is not frozen there.</summary>
+    Private Shared Function WindowOnScreen(ByVal hWnd As IntPtr) As Boolean
+        Try
+            Return IsWindowVisible(hWnd)
+        Catch ex As EntryPointNotFoundException
+            Return False
+        Catch ex As DllNotFoundException
+            Return False
+        End Try
     End Function
 
     <DllImport("user32.dll")>
