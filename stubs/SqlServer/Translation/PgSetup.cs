@@ -482,14 +482,21 @@ CREATE OR REPLACE FUNCTION tsql.string_split(text, text) RETURNS TABLE (value ci
   'SELECT x::citext FROM unnest(string_to_array($1, $2)) AS x';
 
 -- catalog views
+-- a database's creation time (its first file's); the same on every read, as the program hashes it with database_guid
+CREATE OR REPLACE FUNCTION tsql.db_create_date(oid) RETURNS timestamp(3) LANGUAGE plpgsql STABLE AS $f$
+BEGIN RETURN (pg_stat_file('base/' || $1 || '/PG_VERSION')).modification::timestamp(3);
+EXCEPTION WHEN OTHERS THEN RETURN timestamp '2000-01-01'; END $f$;
 CREATE OR REPLACE VIEW sys.databases AS
   SELECT d.datname::citext AS name,
          CASE lower(d.datname) WHEN 'master' THEN 1 WHEN 'tempdb' THEN 2 WHEN 'model' THEN 3 WHEN 'msdb' THEN 4 ELSE d.oid::int END AS database_id,
-         NULL::bytea AS owner_sid, statement_timestamp()::timestamp(3) AS create_date, 160::smallint AS compatibility_level,
+         NULL::bytea AS owner_sid, tsql.db_create_date(d.oid)::timestamp(3) AS create_date, 160::smallint AS compatibility_level,
          'Arabic_CI_AS'::citext AS collation_name, 0::smallint AS user_access, 'MULTI_USER'::citext AS user_access_desc,
          false AS is_read_only, 0::smallint AS state, 'ONLINE'::citext AS state_desc, 3::smallint AS recovery_model,
          'SIMPLE'::citext AS recovery_model_desc, false AS is_in_standby, NULL::integer AS source_database_id
     FROM pg_database d WHERE NOT d.datistemplate AND d.datname <> 'postgres';
+CREATE OR REPLACE VIEW sys.database_recovery_status AS
+  SELECT d.database_id, md5(d.name || (SELECT oid FROM pg_database WHERE datname = d.name::text))::uuid AS database_guid, NULL::uuid AS family_guid
+    FROM sys.databases d;
 CREATE OR REPLACE VIEW sys.schemas AS
   SELECT CASE n.nspname WHEN 'tsql_information_schema' THEN 'INFORMATION_SCHEMA' ELSE n.nspname END::citext AS name,
          tsql.sid(n.oid) AS schema_id, 1 AS principal_id
