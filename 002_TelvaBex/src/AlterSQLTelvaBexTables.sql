@@ -223,8 +223,8 @@ IF OBJECT_ID(N'dbo.TblBarcode', N'U') IS NULL CREATE TABLE [dbo].[TblBarcode] (
     [Alertefa] decimal(18,3) NULL DEFAULT 0,
     [Alhozma] nvarchar(250) NULL,
     [Altol] decimal(18,3) NULL DEFAULT 0,
-    [BarcodeSale] bit NULL DEFAULT 0,
-    [BarcodeUnitID] bit NULL DEFAULT 0,
+    [BarcodeSale] decimal(18,3) NULL DEFAULT 0,
+    [BarcodeUnitID] bigint NULL DEFAULT 0,
     [ItemBarcode] nvarchar(250) NULL,
     [ItemID] bigint NULL DEFAULT 0,
     [SubPackCode] nvarchar(250) NULL)
@@ -232,8 +232,8 @@ IF COL_LENGTH(N'dbo.TblBarcode', N'Alard') IS NULL ALTER TABLE [dbo].[TblBarcode
 IF COL_LENGTH(N'dbo.TblBarcode', N'Alertefa') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Alertefa] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBarcode', N'Alhozma') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Alhozma] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBarcode', N'Altol') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Altol] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblBarcode', N'BarcodeSale') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [BarcodeSale] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblBarcode', N'BarcodeUnitID') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [BarcodeUnitID] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblBarcode', N'BarcodeSale') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [BarcodeSale] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblBarcode', N'BarcodeUnitID') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [BarcodeUnitID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBarcode', N'ItemBarcode') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [ItemBarcode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBarcode', N'ItemID') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBarcode', N'SubPackCode') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [SubPackCode] nvarchar(250) NULL
@@ -241,12 +241,12 @@ IF COL_LENGTH(N'dbo.TblBarcode', N'SubPackCode') IS NULL ALTER TABLE [dbo].[TblB
 --[TblBarcodeCreator]
 IF OBJECT_ID(N'dbo.TblBarcodeCreator', N'U') IS NULL CREATE TABLE [dbo].[TblBarcodeCreator] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Barcode] bit NULL DEFAULT 0,
+    [Barcode] nvarchar(250) NULL,
     [ChHideSar] bit NULL DEFAULT 0,
     [Text1] nvarchar(max) NULL,
     [Text2] nvarchar(max) NULL,
     [Titel] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'Barcode') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [Barcode] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'Barcode') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [Barcode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'ChHideSar') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [ChHideSar] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'Text1') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [Text1] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'Text2') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [Text2] nvarchar(max) NULL
@@ -274,6 +274,7 @@ IF OBJECT_ID(N'dbo.TblBranch', N'U') IS NULL CREATE TABLE [dbo].[TblBranch] (
     [HideBranch] bit NULL DEFAULT 0,
     [InterBranchTreeID] bigint NULL DEFAULT 0,
     [IsMainBranch] bit NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0)
@@ -296,6 +297,7 @@ IF COL_LENGTH(N'dbo.TblBranch', N'EditUser') IS NULL ALTER TABLE [dbo].[TblBranc
 IF COL_LENGTH(N'dbo.TblBranch', N'HideBranch') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [HideBranch] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBranch', N'InterBranchTreeID') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [InterBranchTreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBranch', N'IsMainBranch') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [IsMainBranch] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblBranch', N'Name') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBranch', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblBranch', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblBranch', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblBranch] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -408,344 +410,30 @@ IF COL_LENGTH(N'dbo.TblCompany', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblComp
 IF COL_LENGTH(N'dbo.TblCompany', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblCompany] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCompany', N'TreeID') IS NULL ALTER TABLE [dbo].[TblCompany] ADD [TreeID] bigint NULL DEFAULT 0
 
---[TblCrmAccess]
-IF OBJECT_ID(N'dbo.TblCrmAccess', N'U') IS NULL CREATE TABLE [dbo].[TblCrmAccess] (
-    [CanAmounts] bit NULL DEFAULT 0,
-    [CanArchive] bit NULL DEFAULT 0,
-    [CanAssign] bit NULL DEFAULT 0,
-    [CanExport] bit NULL DEFAULT 0,
-    [CanSend] bit NULL DEFAULT 0,
-    [Enabled] bigint NULL DEFAULT 0,
-    [RoleCode] nvarchar(250) NULL,
-    [RowVersion] rowversion NOT NULL,
-    [TeamId] bigint NULL DEFAULT 0,
-    [UserNo] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'CanAmounts') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [CanAmounts] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'CanArchive') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [CanArchive] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'CanAssign') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [CanAssign] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'CanExport') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [CanExport] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'CanSend') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [CanSend] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'Enabled') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [Enabled] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'RoleCode') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [RoleCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [RowVersion] rowversion NOT NULL
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'TeamId') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [TeamId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [UserNo] bigint NULL DEFAULT 0
-
---[TblCrmActivity]
-IF OBJECT_ID(N'dbo.TblCrmActivity', N'U') IS NULL CREATE TABLE [dbo].[TblCrmActivity] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AcknowledgedUtc] datetime NULL,
-    [ActivityTypeId] bigint NULL DEFAULT 0,
-    [Archived] nvarchar(250) NULL,
-    [AssignedBy] bigint NULL DEFAULT 0,
-    [AssignedUtc] datetime NULL,
-    [CompletedUtc] datetime NULL,
-    [DealId] bigint NULL DEFAULT 0,
-    [DueDate] datetime NULL,
-    [Name] nvarchar(250) NULL,
-    [OwnerUser] nvarchar(250) NULL,
-    [PartyId] bigint NULL DEFAULT 0,
-    [Priority] bigint NULL DEFAULT 0,
-    [RowVersion] rowversion NOT NULL,
-    [Status] nvarchar(250) NULL,
-    [UpdatedUtc] datetime2 NULL)
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'AcknowledgedUtc') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [AcknowledgedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'ActivityTypeId') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [ActivityTypeId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [Archived] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'AssignedBy') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [AssignedBy] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'AssignedUtc') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [AssignedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'CompletedUtc') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [CompletedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'DealId') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [DealId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'DueDate') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [DueDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'OwnerUser') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [OwnerUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'Priority') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [Priority] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [RowVersion] rowversion NOT NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'Status') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [Status] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'UpdatedUtc') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [UpdatedUtc] datetime2 NULL
-
---[TblCrmCase]
-IF OBJECT_ID(N'dbo.TblCrmCase', N'U') IS NULL CREATE TABLE [dbo].[TblCrmCase] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Archived] nvarchar(250) NULL,
-    [CategoryId] bigint NULL DEFAULT 0,
-    [CreatedUtc] datetime2 NULL,
-    [DueDate] datetime NULL,
-    [Name] nvarchar(250) NULL,
-    [OwnerUser] nvarchar(250) NULL,
-    [PartyId] bigint NULL DEFAULT 0,
-    [Priority] bigint NULL DEFAULT 0,
-    [ReopenCount] bigint NULL DEFAULT 0,
-    [Status] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblCrmCase', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [Archived] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmCase', N'CategoryId') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [CategoryId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmCase', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblCrmCase', N'DueDate') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [DueDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmCase', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmCase', N'OwnerUser') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [OwnerUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmCase', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmCase', N'Priority') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [Priority] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmCase', N'ReopenCount') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [ReopenCount] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmCase', N'Status') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [Status] nvarchar(250) NULL
-
---[TblCrmContact]
-IF OBJECT_ID(N'dbo.TblCrmContact', N'U') IS NULL CREATE TABLE [dbo].[TblCrmContact] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Archived] nvarchar(250) NULL,
-    [Consent] nvarchar(250) NULL,
-    [PartyContactID] bigint NULL DEFAULT 0,
-    [PartyId] bigint NULL DEFAULT 0,
-    [WhatsApp] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblCrmContact', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmContact] ADD [Archived] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmContact', N'Consent') IS NULL ALTER TABLE [dbo].[TblCrmContact] ADD [Consent] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmContact', N'PartyContactID') IS NULL ALTER TABLE [dbo].[TblCrmContact] ADD [PartyContactID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmContact', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmContact] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmContact', N'WhatsApp') IS NULL ALTER TABLE [dbo].[TblCrmContact] ADD [WhatsApp] nvarchar(250) NULL
-
---[TblCrmDeal]
-IF OBJECT_ID(N'dbo.TblCrmDeal', N'U') IS NULL CREATE TABLE [dbo].[TblCrmDeal] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Archived] nvarchar(250) NULL,
-    [ClosedUtc] datetime NULL,
-    [CreatedUtc] datetime2 NULL,
-    [CurrencyId] bigint NULL DEFAULT 0,
-    [DueDate] datetime NULL,
-    [ExpectedDate] datetime NULL,
-    [ExpectedValue] decimal(18,3) NULL DEFAULT 0,
-    [IsQualified] bit NULL DEFAULT 0,
-    [Name] nvarchar(250) NULL,
-    [OwnerUser] nvarchar(250) NULL,
-    [PartyId] bigint NULL DEFAULT 0,
-    [QualifiedUtc] datetime NULL,
-    [ResumeDate] datetime NULL,
-    [SourceId] bigint NULL DEFAULT 0,
-    [StageId] bigint NULL DEFAULT 0,
-    [Status] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [Archived] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'ClosedUtc') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [ClosedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'CurrencyId') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [CurrencyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'DueDate') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [DueDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'ExpectedDate') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [ExpectedDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'ExpectedValue') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [ExpectedValue] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'IsQualified') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [IsQualified] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'OwnerUser') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [OwnerUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'QualifiedUtc') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [QualifiedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'ResumeDate') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [ResumeDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'SourceId') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [SourceId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'StageId') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [StageId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'Status') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [Status] nvarchar(250) NULL
-
---[TblCrmDocument]
-IF OBJECT_ID(N'dbo.TblCrmDocument', N'U') IS NULL CREATE TABLE [dbo].[TblCrmDocument] (
-    [Available] nvarchar(250) NULL,
-    [Caption] nvarchar(250) NULL,
-    [DatabaseName] nvarchar(250) NULL,
-    [DocumentId] bigint NULL DEFAULT 0,
-    [DocumentType] bigint NULL DEFAULT 0,
-    [EntityId] bigint NULL DEFAULT 0,
-    [EntityKind] bigint NULL DEFAULT 0,
-    [PartyId] bigint NULL DEFAULT 0,
-    [PeriodLabel] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'Available') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [Available] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'Caption') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [Caption] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'DatabaseName') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [DatabaseName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'DocumentId') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [DocumentId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [DocumentType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'EntityId') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [EntityId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'EntityKind') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [EntityKind] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'PeriodLabel') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [PeriodLabel] nvarchar(250) NULL
-
---[TblCrmEvent]
-IF OBJECT_ID(N'dbo.TblCrmEvent', N'U') IS NULL CREATE TABLE [dbo].[TblCrmEvent] (
-    [Action] char(1) NULL,
-    [Details] nvarchar(max) NULL,
-    [EntityId] bigint NULL DEFAULT 0,
-    [EntityKind] bigint NULL DEFAULT 0,
-    [OccurredUtc] datetime NULL,
-    [PartyId] bigint NULL DEFAULT 0,
-    [UserNo] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'Action') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [Action] char(1) NULL
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'Details') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [Details] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'EntityId') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [EntityId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'EntityKind') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [EntityKind] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'OccurredUtc') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [OccurredUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [UserNo] bigint NULL DEFAULT 0
-
---[TblCrmField]
-IF OBJECT_ID(N'dbo.TblCrmField', N'U') IS NULL CREATE TABLE [dbo].[TblCrmField] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Archived] nvarchar(250) NULL,
-    [EntityKind] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmField', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmField] ADD [Archived] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmField', N'EntityKind') IS NULL ALTER TABLE [dbo].[TblCrmField] ADD [EntityKind] bigint NULL DEFAULT 0
-
---[TblCrmFieldValue]
-IF OBJECT_ID(N'dbo.TblCrmFieldValue', N'U') IS NULL CREATE TABLE [dbo].[TblCrmFieldValue] (
-    [EntityId] bigint NULL DEFAULT 0,
-    [FieldId] bigint NULL DEFAULT 0,
-    [Value] decimal(18,3) NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmFieldValue', N'EntityId') IS NULL ALTER TABLE [dbo].[TblCrmFieldValue] ADD [EntityId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmFieldValue', N'FieldId') IS NULL ALTER TABLE [dbo].[TblCrmFieldValue] ADD [FieldId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmFieldValue', N'Value') IS NULL ALTER TABLE [dbo].[TblCrmFieldValue] ADD [Value] decimal(18,3) NULL DEFAULT 0
-
---[TblCrmLookup]
-IF OBJECT_ID(N'dbo.TblCrmLookup', N'U') IS NULL CREATE TABLE [dbo].[TblCrmLookup] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Archived] nvarchar(250) NULL,
-    [ColorKey] nvarchar(250) NULL,
-    [Kind] bigint NULL DEFAULT 0,
-    [Name] nvarchar(250) NULL,
-    [RowVersion] rowversion NOT NULL,
-    [SortOrder] int NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmLookup', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [Archived] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmLookup', N'ColorKey') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [ColorKey] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmLookup', N'Kind') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [Kind] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmLookup', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmLookup', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [RowVersion] rowversion NOT NULL
-IF COL_LENGTH(N'dbo.TblCrmLookup', N'SortOrder') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [SortOrder] int NULL DEFAULT 0
-
---[TblCrmMessage]
-IF OBJECT_ID(N'dbo.TblCrmMessage', N'U') IS NULL CREATE TABLE [dbo].[TblCrmMessage] (
-    [ContactId] bigint NULL DEFAULT 0,
-    [CreatedUtc] datetime2 NULL,
-    [EntityId] bigint NULL DEFAULT 0,
-    [EntityKind] bigint NULL DEFAULT 0,
-    [PartyId] bigint NULL DEFAULT 0,
-    [Recipient] nvarchar(40) NULL,
-    [RequestId] uniqueidentifier NULL,
-    [UserNo] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'ContactId') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [ContactId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'EntityId') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [EntityId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'EntityKind') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [EntityKind] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'Recipient') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [Recipient] nvarchar(40) NULL
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'RequestId') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [RequestId] uniqueidentifier NULL
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [UserNo] bigint NULL DEFAULT 0
-
---[TblCrmParty]
-IF OBJECT_ID(N'dbo.TblCrmParty', N'U') IS NULL CREATE TABLE [dbo].[TblCrmParty] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Archived] nvarchar(250) NULL,
-    [CreatedUtc] datetime2 NULL,
-    [CreditDays] bigint NULL DEFAULT 0,
-    [DueDate] datetime NULL,
-    [Lat] nvarchar(250) NULL,
-    [Lng] nvarchar(250) NULL,
-    [LocationSource] nvarchar(250) NULL,
-    [LocationUtc] datetime NULL,
-    [Name] nvarchar(250) NULL,
-    [OwnerUser] nvarchar(250) NULL,
-    [PartyID] bigint NULL DEFAULT 0,
-    [Phone] nvarchar(250) NULL,
-    [PromisedPayDate] datetime NULL,
-    [SourceId] bigint NULL DEFAULT 0,
-    [TreeID] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmParty', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [Archived] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'CreditDays') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [CreditDays] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmParty', N'DueDate') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [DueDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'Lat') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [Lat] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'Lng') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [Lng] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'LocationSource') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [LocationSource] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'LocationUtc') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [LocationUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'OwnerUser') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [OwnerUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'PartyID') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [PartyID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmParty', N'Phone') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [Phone] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'PromisedPayDate') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [PromisedPayDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'SourceId') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [SourceId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmParty', N'TreeID') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [TreeID] bigint NULL DEFAULT 0
-
---[TblCrmPreference]
-IF OBJECT_ID(N'dbo.TblCrmPreference', N'U') IS NULL CREATE TABLE [dbo].[TblCrmPreference] (
-    [Kind] bigint NULL DEFAULT 0,
-    [Name] nvarchar(250) NULL,
-    [RowVersion] rowversion NOT NULL,
-    [UserNo] bigint NULL DEFAULT 0,
-    [Value] decimal(18,3) NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmPreference', N'Kind') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [Kind] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmPreference', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmPreference', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [RowVersion] rowversion NOT NULL
-IF COL_LENGTH(N'dbo.TblCrmPreference', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [UserNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmPreference', N'Value') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [Value] decimal(18,3) NULL DEFAULT 0
-
---[TblCrmSettings]
-IF OBJECT_ID(N'dbo.TblCrmSettings', N'U') IS NULL CREATE TABLE [dbo].[TblCrmSettings] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [DefaultCreditDays] bigint NULL DEFAULT 0,
-    [Enabled] nvarchar(250) NULL,
-    [StaleDealDays] bigint NULL DEFAULT 0,
-    [Version] nvarchar(250) NULL,
-    [VisitMatchMeters] decimal(18,3) NULL DEFAULT 0,
-    [VisitProofEnabled] bit NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmSettings', N'DefaultCreditDays') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [DefaultCreditDays] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmSettings', N'Enabled') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [Enabled] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmSettings', N'StaleDealDays') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [StaleDealDays] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmSettings', N'Version') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [Version] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmSettings', N'VisitMatchMeters') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [VisitMatchMeters] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmSettings', N'VisitProofEnabled') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [VisitProofEnabled] bit NULL DEFAULT 0
-
---[TblCrmVisit]
-IF OBJECT_ID(N'dbo.TblCrmVisit', N'U') IS NULL CREATE TABLE [dbo].[TblCrmVisit] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ActivityId] bigint NULL DEFAULT 0,
-    [CheckInAccuracy] bit NULL DEFAULT 0,
-    [CheckInDenied] bit NULL DEFAULT 0,
-    [CheckInLat] bit NULL DEFAULT 0,
-    [CheckInLng] bit NULL DEFAULT 0,
-    [CheckInUtc] bit NULL DEFAULT 0,
-    [CheckOutAccuracy] bit NULL DEFAULT 0,
-    [CheckOutLat] bit NULL DEFAULT 0,
-    [CheckOutLng] bit NULL DEFAULT 0,
-    [CheckOutUtc] bit NULL DEFAULT 0,
-    [DistanceMeters] decimal(18,3) NULL DEFAULT 0,
-    [Notes] nvarchar(max) NULL,
-    [PartyId] bigint NULL DEFAULT 0,
-    [PhotoFileID] bigint NULL DEFAULT 0,
-    [Source] nvarchar(250) NULL,
-    [UserNo] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'ActivityId') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [ActivityId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInAccuracy') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInAccuracy] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInDenied') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInDenied] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInLat') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInLat] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInLng') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInLng] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInUtc') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInUtc] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutAccuracy') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutAccuracy] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutLat') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutLat] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutLng') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutLng] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutUtc') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutUtc] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'DistanceMeters') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [DistanceMeters] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'Notes') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [Notes] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'PhotoFileID') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [PhotoFileID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'Source') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [Source] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [UserNo] bigint NULL DEFAULT 0
-
 --[TblCurrency]
 IF OBJECT_ID(N'dbo.TblCurrency', N'U') IS NULL CREATE TABLE [dbo].[TblCurrency] (
     [CurrID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [CurrCost] decimal(18,3) NULL DEFAULT 0,
+    [Currda] decimal(18,3) NULL DEFAULT 0,
     [Currency] nvarchar(250) NULL,
+    [Currma] decimal(18,3) NULL DEFAULT 0,
     [CurrMelsavel] nvarchar(250) NULL,
     [CurrName] nvarchar(250) NULL,
     [CurrNo] bigint NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
     [Sheet_EsalCurrID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblCurrency', N'CurrCost') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [CurrCost] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCurrency', N'Currda') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Currda] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCurrency', N'Currency') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Currency] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblCurrency', N'Currma') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Currma] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCurrency', N'CurrMelsavel') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [CurrMelsavel] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCurrency', N'CurrName') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [CurrName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCurrency', N'CurrNo') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [CurrNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCurrency', N'CurrSarf') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [CurrSarf] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCurrency', N'Del') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Del] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCurrency', N'Name') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCurrency', N'Sheet_EsalCurrID') IS NULL ALTER TABLE [dbo].[TblCurrency] ADD [Sheet_EsalCurrID] bigint NULL DEFAULT 0
 
 --[TblCurrencyEsalCharge]
@@ -870,6 +558,7 @@ IF COL_LENGTH(N'dbo.TblDoctor', N'TreeID') IS NULL ALTER TABLE [dbo].[TblDoctor]
 --[TblDoctorEncounter]
 IF OBJECT_ID(N'dbo.TblDoctorEncounter', N'U') IS NULL CREATE TABLE [dbo].[TblDoctorEncounter] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AmendmentReason] nvarchar(max) NULL,
     [AssessmentSummary] nvarchar(250) NULL,
     [ChiefComplaint] nvarchar(250) NULL,
     [CompletedDate] date NULL,
@@ -887,8 +576,9 @@ IF OBJECT_ID(N'dbo.TblDoctorEncounter', N'U') IS NULL CREATE TABLE [dbo].[TblDoc
     [EiadaTypeNo] bigint NULL DEFAULT 0,
     [EncounterDate] datetime NULL,
     [EncounterTime] datetime NULL,
-    [EncounterType] bigint NULL DEFAULT 0,
+    [EncounterType] nvarchar(250) NULL,
     [EnterNo] bigint NULL DEFAULT 0,
+    [EpisodeID] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [FollowUpDate] datetime NULL,
     [IsCompleted] bit NULL DEFAULT 0,
@@ -907,6 +597,7 @@ IF OBJECT_ID(N'dbo.TblDoctorEncounter', N'U') IS NULL CREATE TABLE [dbo].[TblDoc
     [Status] nvarchar(250) NULL,
     [SubjectiveSummary] nvarchar(250) NULL,
     [VersionNo] nvarchar(250) NULL)
+IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'AmendmentReason') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [AmendmentReason] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'AssessmentSummary') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [AssessmentSummary] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'ChiefComplaint') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [ChiefComplaint] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'CompletedDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [CompletedDate] date NULL
@@ -924,8 +615,9 @@ IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EiadaNo') IS NULL ALTER TABLE [dbo].[
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EiadaTypeNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EiadaTypeNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EncounterDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EncounterDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EncounterTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EncounterTime] datetime NULL
-IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EncounterType') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EncounterType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EncounterType') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EncounterType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EnterNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EnterNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'EpisodeID') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [EpisodeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'FollowUpDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [FollowUpDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'IsCompleted') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [IsCompleted] bit NULL DEFAULT 0
@@ -945,19 +637,85 @@ IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'Status') IS NULL ALTER TABLE [dbo].[T
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'SubjectiveSummary') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [SubjectiveSummary] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounter', N'VersionNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounter] ADD [VersionNo] nvarchar(250) NULL
 
+--[TblDoctorEncounterAudit]
+IF OBJECT_ID(N'dbo.TblDoctorEncounterAudit', N'U') IS NULL CREATE TABLE [dbo].[TblDoctorEncounterAudit] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ActingDocNo] bigint NULL DEFAULT 0,
+    [ActionKind] nvarchar(50) NULL,
+    [ComputerName] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DetailText] nvarchar(max) NULL,
+    [EncounterID] bigint NULL DEFAULT 0,
+    [EventDate] date NULL,
+    [EventText] nvarchar(max) NULL,
+    [EventTime] time(7) NULL,
+    [EventType] nvarchar(100) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [Section] nvarchar(200) NULL,
+    [SickNo] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'ActingDocNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [ActingDocNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'ActionKind') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [ActionKind] nvarchar(50) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'ComputerName') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [ComputerName] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'Del') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [Del] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'DetailText') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [DetailText] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'EncounterID') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [EncounterID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'EventDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [EventDate] date NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'EventText') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [EventText] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'EventTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [EventTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'EventType') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [EventType] nvarchar(100) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [SaveDate] date NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [SaveUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'Section') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [Section] nvarchar(200) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'SickNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [SickNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterAudit', N'UserNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterAudit] ADD [UserNo] bigint NULL DEFAULT 0
+
 --[TblDoctorEncounterDiagnosis]
 IF OBJECT_ID(N'dbo.TblDoctorEncounterDiagnosis', N'U') IS NULL CREATE TABLE [dbo].[TblDoctorEncounterDiagnosis] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AddToProblemList] nvarchar(250) NULL,
+    [BodySite] nvarchar(250) NULL,
+    [ClinicalStatus] nvarchar(250) NULL,
+    [CodeDisplay] nvarchar(250) NULL,
+    [CodeSystem] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
+    [DiagnosisCode] nvarchar(250) NULL,
     [DiagnosisText] nvarchar(max) NULL,
+    [DiagnosisType] bigint NULL DEFAULT 0,
     [EncounterID] bigint NULL DEFAULT 0,
     [IsPrimary] bit NULL DEFAULT 0,
-    [SequenceNo] bigint NULL DEFAULT 0)
+    [Laterality] nvarchar(250) NULL,
+    [Notes] nvarchar(max) NULL,
+    [OnsetDate] datetime NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SequenceNo] bigint NULL DEFAULT 0,
+    [Severity] varchar(20) NULL,
+    [VerificationStatus] nvarchar(250) NULL)
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'AddToProblemList') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [AddToProblemList] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'BodySite') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [BodySite] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'ClinicalStatus') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [ClinicalStatus] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'CodeDisplay') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [CodeDisplay] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'CodeSystem') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [CodeSystem] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'Del') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [Del] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'DiagnosisCode') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [DiagnosisCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'DiagnosisText') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [DiagnosisText] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'DiagnosisType') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [DiagnosisType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'EncounterID') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [EncounterID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'IsPrimary') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [IsPrimary] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'Laterality') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [Laterality] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'Notes') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [Notes] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'OnsetDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [OnsetDate] datetime NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [SaveDate] date NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'SequenceNo') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [SequenceNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'Severity') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [Severity] varchar(20) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'VerificationStatus') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [VerificationStatus] nvarchar(250) NULL
 
 --[TblDoctorEncounterFieldValue]
 IF OBJECT_ID(N'dbo.TblDoctorEncounterFieldValue', N'U') IS NULL CREATE TABLE [dbo].[TblDoctorEncounterFieldValue] (
@@ -1004,45 +762,10 @@ IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'ValueType') IS NULL ALTER T
 --[TblDocType]
 IF OBJECT_ID(N'dbo.TblDocType', N'U') IS NULL CREATE TABLE [dbo].[TblDocType] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [DocType] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblDocType', N'DocType') IS NULL ALTER TABLE [dbo].[TblDocType] ADD [DocType] bigint NULL DEFAULT 0
-
---[TblDocumentClassificationSession]
-IF OBJECT_ID(N'dbo.TblDocumentClassificationSession', N'U') IS NULL CREATE TABLE [dbo].[TblDocumentClassificationSession] (
     [Del] int NULL DEFAULT 0,
-    [ExpiresUtc] datetime2 NULL,
-    [MaxLevel] bigint NULL DEFAULT 0,
-    [PermissionGeneration] nvarchar(250) NULL,
-    [SaveDate] date NULL,
-    [SaveTime] time(7) NULL,
-    [SaveUser] bigint NULL DEFAULT 0,
-    [SessionID] bigint NULL DEFAULT 0,
-    [UserNo] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'Del') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [Del] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'ExpiresUtc') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [ExpiresUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'MaxLevel') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [MaxLevel] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'PermissionGeneration') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [PermissionGeneration] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [SaveDate] date NULL
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [SaveTime] time(7) NULL
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [SaveUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'SessionID') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [SessionID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'UserNo') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [UserNo] bigint NULL DEFAULT 0
-
---[TblDocumentClassificationShareOrigin]
-IF OBJECT_ID(N'dbo.TblDocumentClassificationShareOrigin', N'U') IS NULL CREATE TABLE [dbo].[TblDocumentClassificationShareOrigin] (
-    [Id] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [CloudArmedUtc] datetime NULL,
-    [OriginID] bigint NULL DEFAULT 0,
-    [Secret] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblDocumentClassificationShareOrigin', N'CloudArmedUtc') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationShareOrigin] ADD [CloudArmedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblDocumentClassificationShareOrigin', N'OriginID') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationShareOrigin] ADD [OriginID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblDocumentClassificationShareOrigin', N'Secret') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationShareOrigin] ADD [Secret] nvarchar(250) NULL
-
---[TblDocumentClassificationSnapshotState]
-IF OBJECT_ID(N'dbo.TblDocumentClassificationSnapshotState', N'U') IS NULL CREATE TABLE [dbo].[TblDocumentClassificationSnapshotState] (
-    [Id] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Generation] decimal(18,3) NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSnapshotState', N'Generation') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSnapshotState] ADD [Generation] decimal(18,3) NULL DEFAULT 0
+    [DocType] bigint NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblDocType', N'Del') IS NULL ALTER TABLE [dbo].[TblDocType] ADD [Del] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDocType', N'DocType') IS NULL ALTER TABLE [dbo].[TblDocType] ADD [DocType] bigint NULL DEFAULT 0
 
 --[TblDocumentLink]
 IF OBJECT_ID(N'dbo.TblDocumentLink', N'U') IS NULL CREATE TABLE [dbo].[TblDocumentLink] (
@@ -1159,8 +882,8 @@ IF OBJECT_ID(N'dbo.TblEsal', N'U') IS NULL CREATE TABLE [dbo].[TblEsal] (
     [CurrCost_ma] decimal(18,3) NULL DEFAULT 0,
     [CurrEsalAlkhasm] decimal(18,3) NULL DEFAULT 0,
     [CurrEsalAlQema] decimal(18,3) NULL DEFAULT 0,
-    [CurrEsalAlQema_da] nvarchar(250) NULL,
-    [CurrEsalAlQema_ma] nvarchar(250) NULL,
+    [CurrEsalAlQema_da] decimal(18,3) NULL DEFAULT 0,
+    [CurrEsalAlQema_ma] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
     [CurrID_da] bigint NULL DEFAULT 0,
     [CurrID_ma] bigint NULL DEFAULT 0,
@@ -1181,13 +904,14 @@ IF OBJECT_ID(N'dbo.TblEsal', N'U') IS NULL CREATE TABLE [dbo].[TblEsal] (
     [EditUser] bigint NULL DEFAULT 0,
     [EsalAlkhasm] decimal(18,3) NULL DEFAULT 0,
     [EsalAlQema] decimal(18,3) NULL DEFAULT 0,
-    [EsalAlQema_da] nvarchar(250) NULL,
+    [EsalAlQema_da] decimal(18,3) NULL DEFAULT 0,
     [EsalAlQema_ma] decimal(18,3) NULL DEFAULT 0,
     [EsalID] bigint NULL DEFAULT 0,
     [EsalNote] nvarchar(max) NULL,
-    [EsalPrinted] nvarchar(250) NULL,
+    [EsalPrinted] int NULL DEFAULT 0,
     [EsalSarfTypeWelvezoDriver] decimal(18,3) NULL DEFAULT 0,
     [EsalSarfWelvezoDriver] decimal(18,3) NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
     [FatoraID] bigint NULL DEFAULT 0,
     [FatoraMasrofID] bigint NULL DEFAULT 0,
     [FatoraType] bigint NULL DEFAULT 0,
@@ -1224,8 +948,8 @@ IF COL_LENGTH(N'dbo.TblEsal', N'CurrCost_da') IS NULL ALTER TABLE [dbo].[TblEsal
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrCost_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrCost_ma] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlkhasm') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlkhasm] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema_da] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema_ma] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema_da] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema_ma] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrID_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrID_da] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrID_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrID_ma] bigint NULL DEFAULT 0
@@ -1246,13 +970,14 @@ IF COL_LENGTH(N'dbo.TblEsal', N'EditTime') IS NULL ALTER TABLE [dbo].[TblEsal] A
 IF COL_LENGTH(N'dbo.TblEsal', N'EditUser') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlkhasm') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlkhasm] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema_da] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema_da] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema_ma] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalNote') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalNote] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblEsal', N'EsalPrinted') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalPrinted] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblEsal', N'EsalPrinted') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalPrinted] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalSarfTypeWelvezoDriver') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalSarfTypeWelvezoDriver] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalSarfWelvezoDriver') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalSarfWelvezoDriver] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEsal', N'Family') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [Family] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblEsal', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'FatoraMasrofID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [FatoraMasrofID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'FatoraType') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [FatoraType] bigint NULL DEFAULT 0
@@ -1319,7 +1044,7 @@ IF OBJECT_ID(N'dbo.TblEwa', N'U') IS NULL CREATE TABLE [dbo].[TblEwa] (
     [ItemID] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [RoomChargeUnit] nvarchar(250) NULL,
-    [RoomInvoiceDays] bigint NULL DEFAULT 0,
+    [RoomInvoiceDays] int NULL DEFAULT 0,
     [RoomInvoiceDocumentType] bigint NULL DEFAULT 0,
     [RoomInvoiceID] bigint NULL DEFAULT 0,
     [RoomNo] nvarchar(250) NULL,
@@ -1347,7 +1072,7 @@ IF COL_LENGTH(N'dbo.TblEwa', N'FileExit') IS NULL ALTER TABLE [dbo].[TblEwa] ADD
 IF COL_LENGTH(N'dbo.TblEwa', N'ItemID') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEwa', N'Note') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblEwa', N'RoomChargeUnit') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomChargeUnit] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblEwa', N'RoomInvoiceDays') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomInvoiceDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEwa', N'RoomInvoiceDays') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomInvoiceDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEwa', N'RoomInvoiceDocumentType') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomInvoiceDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEwa', N'RoomInvoiceID') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomInvoiceID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEwa', N'RoomNo') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomNo] nvarchar(250) NULL
@@ -1361,8 +1086,8 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [BillState] bigint NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
-    [CheckInDate] bit NULL DEFAULT 0,
-    [CheckOutDate] bit NULL DEFAULT 0,
+    [CheckInDate] datetime NULL,
+    [CheckOutDate] datetime NULL,
     [CompanyID] bigint NULL DEFAULT 0,
     [CurrFatoraAlbaqy] decimal(18,3) NULL DEFAULT 0,
     [CurrFatoraAlkhasm] decimal(18,3) NULL DEFAULT 0,
@@ -1392,6 +1117,7 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [EstelamType] bigint NULL DEFAULT 0,
     [ExpectedDate] datetime NULL,
     [ExpenseAllocationMode] bigint NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
     [FatoraAlbaqy] decimal(18,3) NULL DEFAULT 0,
     [FatoraAlkhasm] decimal(18,3) NULL DEFAULT 0,
     [FatoraAlmadfo] decimal(18,3) NULL DEFAULT 0,
@@ -1400,7 +1126,7 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [FatoraBusy] decimal(18,3) NULL DEFAULT 0,
     [FatoraBusyHost] nvarchar(250) NULL,
     [FatoraBusyUntil] datetime NULL,
-    [FatoraBusyUser] nvarchar(250) NULL,
+    [FatoraBusyUser] bigint NULL DEFAULT 0,
     [FatoraDetailsNote] nvarchar(max) NULL,
     [FatoraDocumentType] bigint NULL DEFAULT 0,
     [FatoraGarmetraDocumentType] bigint NULL DEFAULT 0,
@@ -1409,7 +1135,7 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [FatoraID] bigint NULL DEFAULT 0,
     [FatoraNote] nvarchar(max) NULL,
     [FatoraPayShraID] bigint NULL DEFAULT 0,
-    [FatoraPrinted] decimal(18,3) NULL DEFAULT 0,
+    [FatoraPrinted] int NULL DEFAULT 0,
     [FatoraTotal] decimal(18,3) NULL DEFAULT 0,
     [FatoraType] bigint NULL DEFAULT 0,
     [FinancialTxnID] bigint NULL DEFAULT 0,
@@ -1423,6 +1149,7 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [HasMarbleDetails] bit NULL DEFAULT 0,
     [KeyId] bigint NULL DEFAULT 0,
     [ManufacturingBatchVersion] decimal(18,3) NULL DEFAULT 0,
+    [Net] decimal(18,3) NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [OfflineRef] nvarchar(250) NULL,
     [OrderClosedBy] nvarchar(250) NULL,
@@ -1439,11 +1166,13 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [SaveTime] time NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [Sheet] nvarchar(250) NULL,
+    [SheetID] bigint NULL DEFAULT 0,
     [ShiftID] bigint NULL DEFAULT 0,
     [ShippingComID] bigint NULL DEFAULT 0,
     [SourcePrescriptionID] bigint NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0,
     [ToStoreID] bigint NULL DEFAULT 0,
+    [Total] decimal(18,3) NULL DEFAULT 0,
     [ToTreeCostID] bigint NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0,
@@ -1451,11 +1180,12 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [TreeID_Card] bigint NULL DEFAULT 0,
     [TreeID_Khazena] bigint NULL DEFAULT 0,
     [TreeID_Mandob] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0,
     [VarianceAwaiting] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblFatora', N'BillState') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [BillState] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'BranchID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [BranchID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'CheckInDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CheckInDate] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'CheckOutDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CheckOutDate] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'CheckInDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CheckInDate] datetime NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'CheckOutDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CheckOutDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'CompanyID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CompanyID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlbaqy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlbaqy] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlkhasm') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlkhasm] decimal(18,3) NULL DEFAULT 0
@@ -1485,6 +1215,7 @@ IF COL_LENGTH(N'dbo.TblFatora', N'EstehqaqDate') IS NULL ALTER TABLE [dbo].[TblF
 IF COL_LENGTH(N'dbo.TblFatora', N'EstelamType') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [EstelamType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ExpectedDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ExpectedDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'ExpenseAllocationMode') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ExpenseAllocationMode] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'Family') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Family] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlbaqy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlbaqy] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlkhasm') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlkhasm] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlmadfo') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraAlmadfo] decimal(18,3) NULL DEFAULT 0
@@ -1493,7 +1224,7 @@ IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlsafy') IS NULL ALTER TABLE [dbo].[TblF
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusy] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusyHost') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusyHost] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusyUntil') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusyUntil] datetime NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusyUser') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusyUser] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusyUser') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusyUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraDetailsNote') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraDetailsNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraDocumentType') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraGarmetraDocumentType') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraGarmetraDocumentType] bigint NULL DEFAULT 0
@@ -1502,7 +1233,7 @@ IF COL_LENGTH(N'dbo.TblFatora', N'FatoraGridNote') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraNote') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraPayShraID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraPayShraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraPrinted') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraPrinted] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraPrinted') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraPrinted] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraTotal') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraTotal] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraType') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FinancialTxnID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FinancialTxnID] bigint NULL DEFAULT 0
@@ -1516,6 +1247,7 @@ IF COL_LENGTH(N'dbo.TblFatora', N'HajezID') IS NULL ALTER TABLE [dbo].[TblFatora
 IF COL_LENGTH(N'dbo.TblFatora', N'HasMarbleDetails') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [HasMarbleDetails] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'KeyId') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [KeyId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ManufacturingBatchVersion') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ManufacturingBatchVersion] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'Net') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Net] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'Note') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'OfflineRef') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [OfflineRef] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'OrderClosedBy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [OrderClosedBy] nvarchar(250) NULL
@@ -1532,11 +1264,13 @@ IF COL_LENGTH(N'dbo.TblFatora', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblFator
 IF COL_LENGTH(N'dbo.TblFatora', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [SaveTime] time NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'Sheet') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Sheet] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'SheetID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [SheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ShiftID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ShiftID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ShippingComID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ShippingComID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'SourcePrescriptionID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [SourcePrescriptionID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'StoreID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [StoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ToStoreID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ToStoreID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'Total') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [Total] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'ToTreeCostID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [ToTreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'TreeCostID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [TreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'TreeID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [TreeID] bigint NULL DEFAULT 0
@@ -1544,6 +1278,7 @@ IF COL_LENGTH(N'dbo.TblFatora', N'TreeID_2') IS NULL ALTER TABLE [dbo].[TblFator
 IF COL_LENGTH(N'dbo.TblFatora', N'TreeID_Card') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [TreeID_Card] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'TreeID_Khazena') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [TreeID_Khazena] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'TreeID_Mandob') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [TreeID_Mandob] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'UserNo') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [UserNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'VarianceAwaiting') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [VarianceAwaiting] nvarchar(250) NULL
 
 --[TblFatoraCostSource]
@@ -1609,6 +1344,7 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [Almadfo] decimal(18,3) NULL DEFAULT 0,
     [AltahmelQema] decimal(18,3) NULL DEFAULT 0,
     [Altol] decimal(18,3) NULL DEFAULT 0,
+    [BarcodeID] bigint NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CarIDNo] nvarchar(250) NULL,
     [CostAllocationPercent] decimal(18,3) NULL DEFAULT 0,
@@ -1617,9 +1353,12 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [CurrSar] decimal(18,3) NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
     [CysarexBarcode] nvarchar(250) NULL,
-    [CysarexBarcodeID] decimal(18,3) NULL DEFAULT 0,
+    [CysarexBarcodeID] bigint NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
+    [DocumentWait] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
     [EiadaNo] bigint NULL DEFAULT 0,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
     [ExpectedDate] datetime NULL,
@@ -1657,8 +1396,10 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [Printed] int NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
     [ProjectItemID] bigint NULL DEFAULT 0,
+    [QaidID] bigint NULL DEFAULT 0,
     [RecNote] nvarchar(max) NULL,
     [Sar] decimal(18,3) NULL DEFAULT 0,
+    [SaveUser] bigint NULL DEFAULT 0,
     [SilaLineOrder] bigint NULL DEFAULT 0,
     [SlahiaDate] date NULL,
     [StoreID] bigint NULL DEFAULT 0,
@@ -1679,6 +1420,7 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Alhozma') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Almadfo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Almadfo] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'AltahmelQema') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [AltahmelQema] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Altol') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Altol] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'BarcodeID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [BarcodeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'BranchID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CarIDNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CarIDNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CostAllocationPercent') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CostAllocationPercent] decimal(18,3) NULL DEFAULT 0
@@ -1687,9 +1429,12 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CurrID') IS NULL ALTER TABLE [dbo].[TblF
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CurrSar') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CurrSar] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CurrSarf') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CurrSarf] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CysarexBarcode') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CysarexBarcode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CysarexBarcodeID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CysarexBarcodeID] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CysarexBarcodeID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CysarexBarcodeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'DocNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [DocNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [DocumentType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'DocumentWait') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [DocumentWait] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'EditDate') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [EditDate] date NULL
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'EditTime') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [EiadaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'EiadaTypeNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [EiadaTypeNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ExpectedDate') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ExpectedDate] datetime NULL
@@ -1727,8 +1472,10 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Note') IS NULL ALTER TABLE [dbo].[TblFat
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Printed') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Printed] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ProjectID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ProjectID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ProjectItemID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ProjectItemID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'QaidID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [QaidID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'RecNote') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [RecNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Sar') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Sar] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'SilaLineOrder') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [SilaLineOrder] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'SlahiaDate') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [SlahiaDate] date NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'StoreID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [StoreID] bigint NULL DEFAULT 0
@@ -1783,6 +1530,7 @@ IF OBJECT_ID(N'dbo.TblFinancialTxn', N'U') IS NULL CREATE TABLE [dbo].[TblFinanc
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
     [FinancialTxnID] bigint NULL DEFAULT 0,
     [HeaderTreeCostID] bigint NULL DEFAULT 0,
     [HeaderTreeID] bigint NULL DEFAULT 0,
@@ -1792,7 +1540,7 @@ IF OBJECT_ID(N'dbo.TblFinancialTxn', N'U') IS NULL CREATE TABLE [dbo].[TblFinanc
     [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidID] bigint NULL DEFAULT 0,
     [ReminderDate] datetime NULL,
-    [ReminderLeadMinutes] bigint NULL DEFAULT 0,
+    [ReminderLeadMinutes] int NULL DEFAULT 0,
     [ReminderNote] nvarchar(max) NULL,
     [ReminderOpenedDate] datetime NULL,
     [ReminderTime] datetime NULL,
@@ -1816,6 +1564,7 @@ IF COL_LENGTH(N'dbo.TblFinancialTxn', N'DocumentWait') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'EditDate') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'EditTime') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'EditUser') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFinancialTxn', N'Family') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [Family] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'FinancialTxnID') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [FinancialTxnID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'HeaderTreeCostID') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [HeaderTreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'HeaderTreeID') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [HeaderTreeID] bigint NULL DEFAULT 0
@@ -1825,7 +1574,7 @@ IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ProjectID') IS NULL ALTER TABLE [dbo].[T
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ProjectItemID') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ProjectItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'QaidID') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [QaidID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderDate') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderLeadMinutes') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderLeadMinutes] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderLeadMinutes') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderLeadMinutes] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderNote') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderOpenedDate') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderOpenedDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderTime') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderTime] datetime NULL
@@ -1877,6 +1626,7 @@ IF OBJECT_ID(N'dbo.TblGarmetraAmal', N'U') IS NULL CREATE TABLE [dbo].[TblGarmet
     [OrderFatoraID] bigint NULL DEFAULT 0,
     [OrderSheetID] bigint NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
+    [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidID_GarmetraAmalClose] bigint NULL DEFAULT 0,
     [QaidID_GarmetraAmalCost] bigint NULL DEFAULT 0,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -1908,6 +1658,7 @@ IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'ItemID') IS NULL ALTER TABLE [dbo].[TblG
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'OrderFatoraID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [OrderFatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'OrderSheetID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [OrderSheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'ProjectID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [ProjectID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'ProjectItemID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [ProjectItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'QaidID_GarmetraAmalClose') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [QaidID_GarmetraAmalClose] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'QaidID_GarmetraAmalCost') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [QaidID_GarmetraAmalCost] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -1969,8 +1720,10 @@ IF COL_LENGTH(N'dbo.TblGeneralArchiveFolder', N'SaveUser') IS NULL ALTER TABLE [
 
 --[TblGroupAndSheet]
 IF OBJECT_ID(N'dbo.TblGroupAndSheet', N'U') IS NULL CREATE TABLE [dbo].[TblGroupAndSheet] (
+    [DocumentType] bigint NULL DEFAULT 0,
     [GroupNo] bigint NULL DEFAULT 0,
     [SheetID] bigint NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblGroupAndSheet', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblGroupAndSheet] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGroupAndSheet', N'GroupNo') IS NULL ALTER TABLE [dbo].[TblGroupAndSheet] ADD [GroupNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGroupAndSheet', N'SheetID') IS NULL ALTER TABLE [dbo].[TblGroupAndSheet] ADD [SheetID] bigint NULL DEFAULT 0
 
@@ -2062,6 +1815,7 @@ IF OBJECT_ID(N'dbo.TblInventoryEffectiveMovementLink', N'U') IS NULL CREATE TABL
     [OriginDocumentType] bigint NULL DEFAULT 0,
     [OriginFatoraID] bigint NULL DEFAULT 0,
     [RecordedBy] nvarchar(250) NULL,
+    [SheetID] bigint NULL DEFAULT 0,
     [SourceDocumentType] bigint NULL DEFAULT 0,
     [SourceFatoraID] bigint NULL DEFAULT 0,
     [SourceJardSessionLineID] bigint NULL DEFAULT 0,
@@ -2079,6 +1833,7 @@ IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'NominalDate') IS NULL 
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'OriginDocumentType') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [OriginDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'OriginFatoraID') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [OriginFatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'RecordedBy') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [RecordedBy] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'SheetID') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [SheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'SourceDocumentType') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [SourceDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'SourceFatoraID') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [SourceFatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryEffectiveMovementLink', N'SourceJardSessionLineID') IS NULL ALTER TABLE [dbo].[TblInventoryEffectiveMovementLink] ADD [SourceJardSessionLineID] bigint NULL DEFAULT 0
@@ -2091,7 +1846,7 @@ IF OBJECT_ID(N'dbo.TblInventoryRevaluationAudit', N'U') IS NULL CREATE TABLE [db
     [MovementID] bigint NULL DEFAULT 0,
     [NewCostTotal] decimal(18,3) NULL DEFAULT 0,
     [NewUnitCost] decimal(18,3) NULL DEFAULT 0,
-    [OccurredAt] datetime NULL,
+    [OccurredAt] datetime2(7) NULL,
     [OldCostTotal] decimal(18,3) NULL DEFAULT 0,
     [OldUnitCost] decimal(18,3) NULL DEFAULT 0,
     [TriggerDocumentType] bigint NULL DEFAULT 0,
@@ -2100,7 +1855,7 @@ IF OBJECT_ID(N'dbo.TblInventoryRevaluationAudit', N'U') IS NULL CREATE TABLE [db
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'MovementID') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [MovementID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'NewCostTotal') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [NewCostTotal] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'NewUnitCost') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [NewUnitCost] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'OccurredAt') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [OccurredAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'OccurredAt') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [OccurredAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'OldCostTotal') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [OldCostTotal] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'OldUnitCost') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [OldUnitCost] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'TriggerDocumentType') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [TriggerDocumentType] bigint NULL DEFAULT 0
@@ -2196,6 +1951,7 @@ IF COL_LENGTH(N'dbo.TblInvoicePaymentPreference', N'ShowPaymentForm') IS NULL AL
 IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [ItemID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Attribute] nvarchar(250) NULL,
+    [Balance] decimal(18,3) NULL DEFAULT 0,
     [CarHajez] decimal(18,3) NULL DEFAULT 0,
     [CarHajezDate] datetime NULL,
     [CarHajezName] nvarchar(250) NULL,
@@ -2207,6 +1963,7 @@ IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [CarStoreDate] datetime NULL,
     [CarStoreName] nvarchar(250) NULL,
     [CarYearMade] nvarchar(250) NULL,
+    [CategoryID] bigint NULL DEFAULT 0,
     [CollapsedName] nvarchar(250) NULL,
     [DefultItemBarcode] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
@@ -2223,6 +1980,7 @@ IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [IsMorajaa] bit NULL DEFAULT 0,
     [IsRoom] bit NULL DEFAULT 0,
     [ItemAlwasf] nvarchar(max) NULL,
+    [ItemBarcode] nvarchar(250) NULL,
     [ItemBarPrinter] nvarchar(250) NULL,
     [ItemCost] decimal(21,6) NULL DEFAULT 0,
     [ItemCurrID] bigint NULL DEFAULT 0,
@@ -2261,15 +2019,21 @@ IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [MontajColor3] nvarchar(250) NULL,
     [MontajColor4] nvarchar(250) NULL,
     [MontajColor5] nvarchar(250) NULL,
+    [Name] nvarchar(250) NULL,
     [RoomCareType] bigint NULL DEFAULT 0,
-    [RoomCount] bigint NULL DEFAULT 0,
+    [RoomCount] int NULL DEFAULT 0,
     [RoomFloor] nvarchar(250) NULL,
     [RoomNo] nvarchar(250) NULL,
     [RoomStatus] decimal(18,3) NULL DEFAULT 0,
     [RoomType] bigint NULL DEFAULT 0,
     [SmartDeviceID] bigint NULL DEFAULT 0,
-    [Stock] nvarchar(250) NULL)
+    [SortOrder] int NULL DEFAULT 0,
+    [Stock] nvarchar(250) NULL,
+    [TreeID] bigint NULL DEFAULT 0,
+    [UnitID] bigint NULL DEFAULT 0,
+    [Value] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblItem', N'Attribute') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Attribute] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'Balance') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Balance] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'CarHajez') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarHajez] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'CarHajezDate') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarHajezDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CarHajezName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarHajezName] nvarchar(250) NULL
@@ -2281,6 +2045,7 @@ IF COL_LENGTH(N'dbo.TblItem', N'CarStore') IS NULL ALTER TABLE [dbo].[TblItem] A
 IF COL_LENGTH(N'dbo.TblItem', N'CarStoreDate') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarStoreDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CarStoreName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarStoreName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'CarYearMade') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CarYearMade] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'CategoryID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CategoryID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'CollapsedName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [CollapsedName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'DefultItemBarcode') IS NULL ALTER TABLE [dbo].[TblItem] ADD [DefultItemBarcode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'Del') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Del] int NULL DEFAULT 0
@@ -2297,6 +2062,7 @@ IF COL_LENGTH(N'dbo.TblItem', N'IsKashf') IS NULL ALTER TABLE [dbo].[TblItem] AD
 IF COL_LENGTH(N'dbo.TblItem', N'IsMorajaa') IS NULL ALTER TABLE [dbo].[TblItem] ADD [IsMorajaa] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'IsRoom') IS NULL ALTER TABLE [dbo].[TblItem] ADD [IsRoom] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemAlwasf') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemAlwasf] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'ItemBarcode') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemBarcode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemBarPrinter') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemBarPrinter] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'ItemCost') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemCost] decimal(21,6) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ItemCurrID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemCurrID] bigint NULL DEFAULT 0
@@ -2335,14 +2101,19 @@ IF COL_LENGTH(N'dbo.TblItem', N'MontajColor2') IS NULL ALTER TABLE [dbo].[TblIte
 IF COL_LENGTH(N'dbo.TblItem', N'MontajColor3') IS NULL ALTER TABLE [dbo].[TblItem] ADD [MontajColor3] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'MontajColor4') IS NULL ALTER TABLE [dbo].[TblItem] ADD [MontajColor4] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'MontajColor5') IS NULL ALTER TABLE [dbo].[TblItem] ADD [MontajColor5] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'Name') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'RoomCareType') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomCareType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblItem', N'RoomCount') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'RoomCount') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'RoomFloor') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomFloor] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'RoomNo') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'RoomStatus') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomStatus] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'RoomType') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'SmartDeviceID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [SmartDeviceID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'SortOrder') IS NULL ALTER TABLE [dbo].[TblItem] ADD [SortOrder] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'Stock') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Stock] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'TreeID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [TreeID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'UnitID') IS NULL ALTER TABLE [dbo].[TblItem] ADD [UnitID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'Value') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Value] decimal(18,3) NULL DEFAULT 0
 
 --[TblItemGift]
 IF OBJECT_ID(N'dbo.TblItemGift', N'U') IS NULL CREATE TABLE [dbo].[TblItemGift] (
@@ -2355,13 +2126,6 @@ IF COL_LENGTH(N'dbo.TblItemGift', N'ItemID') IS NULL ALTER TABLE [dbo].[TblItemG
 IF COL_LENGTH(N'dbo.TblItemGift', N'ItemIDGift') IS NULL ALTER TABLE [dbo].[TblItemGift] ADD [ItemIDGift] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItemGift', N'ItemKmiaGift') IS NULL ALTER TABLE [dbo].[TblItemGift] ADD [ItemKmiaGift] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItemGift', N'ItemKmiaToGift') IS NULL ALTER TABLE [dbo].[TblItemGift] ADD [ItemKmiaToGift] decimal(18,3) NULL DEFAULT 0
-
---[TblItemImportLedger]
-IF OBJECT_ID(N'dbo.TblItemImportLedger', N'U') IS NULL CREATE TABLE [dbo].[TblItemImportLedger] (
-    [EntityType] bigint NULL DEFAULT 0,
-    [ImportBatchKey] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblItemImportLedger', N'EntityType') IS NULL ALTER TABLE [dbo].[TblItemImportLedger] ADD [EntityType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblItemImportLedger', N'ImportBatchKey') IS NULL ALTER TABLE [dbo].[TblItemImportLedger] ADD [ImportBatchKey] nvarchar(250) NULL
 
 --[TblItemShortcutButton]
 IF OBJECT_ID(N'dbo.TblItemShortcutButton', N'U') IS NULL CREATE TABLE [dbo].[TblItemShortcutButton] (
@@ -2449,6 +2213,7 @@ IF OBJECT_ID(N'dbo.TblKhedma', N'U') IS NULL CREATE TABLE [dbo].[TblKhedma] (
     [EditUser] bigint NULL DEFAULT 0,
     [EiadaNo] bigint NULL DEFAULT 0,
     [EnterNo] bigint NULL DEFAULT 0,
+    [EsalDon] nvarchar(250) NULL,
     [EsalNo] bigint NULL DEFAULT 0,
     [Examination] nvarchar(250) NULL,
     [FatoraID] bigint NULL DEFAULT 0,
@@ -2463,7 +2228,8 @@ IF OBJECT_ID(N'dbo.TblKhedma', N'U') IS NULL CREATE TABLE [dbo].[TblKhedma] (
     [PayMethod] nvarchar(250) NULL,
     [Prescription] nvarchar(250) NULL,
     [QaidID] bigint NULL DEFAULT 0,
-    [RoomChargeEnterNo] bigint NULL DEFAULT 0,
+    [RequestedDate] datetime NULL,
+    [RoomChargeEnterNo] bigint NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -2477,7 +2243,7 @@ IF OBJECT_ID(N'dbo.TblKhedma', N'U') IS NULL CREATE TABLE [dbo].[TblKhedma] (
     [VisitDon] decimal(18,3) NULL DEFAULT 0,
     [VisitFatra] nvarchar(250) NULL,
     [VisitNo] bigint NULL DEFAULT 0,
-    [VisitType] bigint NULL DEFAULT 0)
+    [VisitType] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblKhedma', N'Advice') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Advice] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'Alkhasm') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Alkhasm] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'Alsafy') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Alsafy] decimal(18,3) NULL DEFAULT 0
@@ -2493,6 +2259,7 @@ IF COL_LENGTH(N'dbo.TblKhedma', N'EditDate') IS NULL ALTER TABLE [dbo].[TblKhedm
 IF COL_LENGTH(N'dbo.TblKhedma', N'EditUser') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [EiadaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'EnterNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [EnterNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblKhedma', N'EsalDon') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [EsalDon] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'EsalNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [EsalNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'Examination') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Examination] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [FatoraID] bigint NULL DEFAULT 0
@@ -2507,7 +2274,8 @@ IF COL_LENGTH(N'dbo.TblKhedma', N'PatientHistory') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblKhedma', N'PayMethod') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [PayMethod] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'Prescription') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Prescription] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'QaidID') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [QaidID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblKhedma', N'RoomChargeEnterNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [RoomChargeEnterNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblKhedma', N'RequestedDate') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [RequestedDate] datetime NULL
+IF COL_LENGTH(N'dbo.TblKhedma', N'RoomChargeEnterNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [RoomChargeEnterNo] bigint NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -2521,7 +2289,7 @@ IF COL_LENGTH(N'dbo.TblKhedma', N'UserName') IS NULL ALTER TABLE [dbo].[TblKhedm
 IF COL_LENGTH(N'dbo.TblKhedma', N'VisitDon') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [VisitDon] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'VisitFatra') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [VisitFatra] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'VisitNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [VisitNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblKhedma', N'VisitType') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [VisitType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblKhedma', N'VisitType') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [VisitType] nvarchar(250) NULL
 
 --[TblLabAssayProfile]
 IF OBJECT_ID(N'dbo.TblLabAssayProfile', N'U') IS NULL CREATE TABLE [dbo].[TblLabAssayProfile] (
@@ -2603,7 +2371,7 @@ IF OBJECT_ID(N'dbo.TblLabDeviceMessage', N'U') IS NULL CREATE TABLE [dbo].[TblLa
     [ProcessingID] bigint NULL DEFAULT 0,
     [RawHash] nvarchar(250) NULL,
     [RawText] nvarchar(max) NULL,
-    [ReceivedAt] datetime NULL,
+    [ReceivedAt] datetime2(7) NULL,
     [RemoteIp] nvarchar(250) NULL,
     [SampleID] bigint NULL DEFAULT 0,
     [Status] nvarchar(250) NULL,
@@ -2617,7 +2385,7 @@ IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ParsedAt') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ProcessingID') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [ProcessingID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'RawHash') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [RawHash] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'RawText') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [RawText] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ReceivedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [ReceivedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ReceivedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [ReceivedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'RemoteIp') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [RemoteIp] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'SampleID') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [SampleID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'Status') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [Status] nvarchar(250) NULL
@@ -2626,7 +2394,7 @@ IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'TotalLength') IS NULL ALTER TABLE [d
 --[TblLabDeviceResult]
 IF OBJECT_ID(N'dbo.TblLabDeviceResult', N'U') IS NULL CREATE TABLE [dbo].[TblLabDeviceResult] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AnalyzedAt] datetime NULL,
+    [AnalyzedAt] datetime2(7) NULL,
     [AppliedReportID] bigint NULL DEFAULT 0,
     [ConvertedValue] decimal(18,3) NULL DEFAULT 0,
     [DeviceCode] nvarchar(250) NULL,
@@ -2646,7 +2414,7 @@ IF OBJECT_ID(N'dbo.TblLabDeviceResult', N'U') IS NULL CREATE TABLE [dbo].[TblLab
     [StatusReason] nvarchar(max) NULL,
     [TargetUnit] nvarchar(250) NULL,
     [TemplateFieldID] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'AnalyzedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [AnalyzedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'AnalyzedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [AnalyzedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'AppliedReportID') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [AppliedReportID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'ConvertedValue') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [ConvertedValue] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'DeviceCode') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [DeviceCode] nvarchar(250) NULL
@@ -2680,11 +2448,13 @@ IF OBJECT_ID(N'dbo.TblLabExternalRequest', N'U') IS NULL CREATE TABLE [dbo].[Tbl
     [EiadaNo] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [PostedQaidID] bigint NULL DEFAULT 0,
+    [RequestedDate] datetime NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [Sex] nvarchar(250) NULL,
     [SickNo] bigint NULL DEFAULT 0,
+    [SourceEncounterID] bigint NULL DEFAULT 0,
     [SupplierTreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'BirthDate') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [BirthDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'CaseName') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [CaseName] nvarchar(250) NULL
@@ -2696,11 +2466,13 @@ IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'EditUser') IS NULL ALTER TABLE [db
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [EiadaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'Note') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'PostedQaidID') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [PostedQaidID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'RequestedDate') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [RequestedDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'Sex') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [Sex] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SickNo') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SickNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SourceEncounterID') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SourceEncounterID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabExternalRequest', N'SupplierTreeID') IS NULL ALTER TABLE [dbo].[TblLabExternalRequest] ADD [SupplierTreeID] bigint NULL DEFAULT 0
 
 --[TblLabInstrument]
@@ -2775,7 +2547,8 @@ IF OBJECT_ID(N'dbo.TblLabNormalValue', N'U') IS NULL CREATE TABLE [dbo].[TblLabN
     [EiadaNo] bigint NULL DEFAULT 0,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
-    [LabMahlolNo] bigint NULL DEFAULT 0)
+    [LabMahlolNo] bigint NULL DEFAULT 0,
+    [LabNormalValue] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'Del') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [DeleteUser] bigint NULL DEFAULT 0
@@ -2783,12 +2556,13 @@ IF COL_LENGTH(N'dbo.TblLabNormalValue', N'EiadaNo') IS NULL ALTER TABLE [dbo].[T
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'EiadaTypeNo') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [EiadaTypeNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'ItemID') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabNormalValue', N'LabMahlolNo') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [LabMahlolNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabNormalValue', N'LabNormalValue') IS NULL ALTER TABLE [dbo].[TblLabNormalValue] ADD [LabNormalValue] decimal(18,3) NULL DEFAULT 0
 
 --[TblLabProfileReference]
 IF OBJECT_ID(N'dbo.TblLabProfileReference', N'U') IS NULL CREATE TABLE [dbo].[TblLabProfileReference] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AgeFromDays] bigint NULL DEFAULT 0,
-    [AgeToDays] bigint NULL DEFAULT 0,
+    [AgeFromDays] int NULL DEFAULT 0,
+    [AgeToDays] int NULL DEFAULT 0,
     [CriticalHigh] nvarchar(250) NULL,
     [CriticalLow] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
@@ -2803,8 +2577,8 @@ IF OBJECT_ID(N'dbo.TblLabProfileReference', N'U') IS NULL CREATE TABLE [dbo].[Tb
     [SaveUser] bigint NULL DEFAULT 0,
     [Sex] nvarchar(250) NULL,
     [SourceNote] nvarchar(max) NULL)
-IF COL_LENGTH(N'dbo.TblLabProfileReference', N'AgeFromDays') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [AgeFromDays] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabProfileReference', N'AgeToDays') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [AgeToDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabProfileReference', N'AgeFromDays') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [AgeFromDays] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabProfileReference', N'AgeToDays') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [AgeToDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabProfileReference', N'CriticalHigh') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [CriticalHigh] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabProfileReference', N'CriticalLow') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [CriticalLow] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabProfileReference', N'Del') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [Del] int NULL DEFAULT 0
@@ -2829,7 +2603,7 @@ IF OBJECT_ID(N'dbo.TblLabQcRecord', N'U') IS NULL CREATE TABLE [dbo].[TblLabQcRe
     [Passed] nvarchar(250) NULL,
     [ProfileID] bigint NULL DEFAULT 0,
     [ReagentLotID] bigint NULL DEFAULT 0,
-    [RunAt] datetime NULL,
+    [RunAt] datetime2(7) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -2840,7 +2614,7 @@ IF COL_LENGTH(N'dbo.TblLabQcRecord', N'ObservedText') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'Passed') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [Passed] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'ProfileID') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [ProfileID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'ReagentLotID') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [ReagentLotID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabQcRecord', N'RunAt') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [RunAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabQcRecord', N'RunAt') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [RunAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -2925,7 +2699,7 @@ IF COL_LENGTH(N'dbo.TblLabReportGroup', N'SaveUser') IS NULL ALTER TABLE [dbo].[
 --[TblLabResultApproval]
 IF OBJECT_ID(N'dbo.TblLabResultApproval', N'U') IS NULL CREATE TABLE [dbo].[TblLabResultApproval] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ApprovedAt] datetime NULL,
+    [ApprovedAt] datetime2(7) NULL,
     [ApprovedBy] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [EditDate] date NULL,
@@ -2941,7 +2715,7 @@ IF OBJECT_ID(N'dbo.TblLabResultApproval', N'U') IS NULL CREATE TABLE [dbo].[TblL
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblLabResultApproval', N'ApprovedAt') IS NULL ALTER TABLE [dbo].[TblLabResultApproval] ADD [ApprovedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabResultApproval', N'ApprovedAt') IS NULL ALTER TABLE [dbo].[TblLabResultApproval] ADD [ApprovedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabResultApproval', N'ApprovedBy') IS NULL ALTER TABLE [dbo].[TblLabResultApproval] ADD [ApprovedBy] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultApproval', N'Del') IS NULL ALTER TABLE [dbo].[TblLabResultApproval] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultApproval', N'EditDate') IS NULL ALTER TABLE [dbo].[TblLabResultApproval] ADD [EditDate] date NULL
@@ -2961,7 +2735,7 @@ IF COL_LENGTH(N'dbo.TblLabResultApproval', N'SaveUser') IS NULL ALTER TABLE [dbo
 --[TblLabResultLineApproval]
 IF OBJECT_ID(N'dbo.TblLabResultLineApproval', N'U') IS NULL CREATE TABLE [dbo].[TblLabResultLineApproval] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ApprovedAt] datetime NULL,
+    [ApprovedAt] datetime2(7) NULL,
     [ApprovedBy] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [EditDate] date NULL,
@@ -2977,7 +2751,7 @@ IF OBJECT_ID(N'dbo.TblLabResultLineApproval', N'U') IS NULL CREATE TABLE [dbo].[
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [ValueID] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblLabResultLineApproval', N'ApprovedAt') IS NULL ALTER TABLE [dbo].[TblLabResultLineApproval] ADD [ApprovedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabResultLineApproval', N'ApprovedAt') IS NULL ALTER TABLE [dbo].[TblLabResultLineApproval] ADD [ApprovedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabResultLineApproval', N'ApprovedBy') IS NULL ALTER TABLE [dbo].[TblLabResultLineApproval] ADD [ApprovedBy] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultLineApproval', N'Del') IS NULL ALTER TABLE [dbo].[TblLabResultLineApproval] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultLineApproval', N'EditDate') IS NULL ALTER TABLE [dbo].[TblLabResultLineApproval] ADD [EditDate] date NULL
@@ -3008,7 +2782,7 @@ IF OBJECT_ID(N'dbo.TblLabResultReport', N'U') IS NULL CREATE TABLE [dbo].[TblLab
     [MedicalServiceID] uniqueidentifier NULL,
     [Method] nvarchar(250) NULL,
     [NarrativeResult] nvarchar(250) NULL,
-    [PublishedAt] datetime NULL,
+    [PublishedAt] datetime2(7) NULL,
     [ReportGroupName] nvarchar(250) NULL,
     [ReportGroupNote] nvarchar(max) NULL,
     [ReportGroupOrder] bigint NULL DEFAULT 0,
@@ -3033,7 +2807,7 @@ IF COL_LENGTH(N'dbo.TblLabResultReport', N'EnteredBy') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'MedicalServiceID') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [MedicalServiceID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'Method') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [Method] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'NarrativeResult') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [NarrativeResult] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblLabResultReport', N'PublishedAt') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [PublishedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabResultReport', N'PublishedAt') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [PublishedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'ReportGroupName') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [ReportGroupName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'ReportGroupNote') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [ReportGroupNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'ReportGroupOrder') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [ReportGroupOrder] bigint NULL DEFAULT 0
@@ -3087,15 +2861,19 @@ IF OBJECT_ID(N'dbo.TblLabResultTemplateField', N'U') IS NULL CREATE TABLE [dbo].
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [EiadaName] nvarchar(250) NULL,
+    [ExamNo] bigint NULL DEFAULT 0,
     [FieldKey] nvarchar(250) NULL,
     [FieldKind] nvarchar(250) NULL,
     [FieldLabel] nvarchar(250) NULL,
     [GroupName] nvarchar(250) NULL,
     [IsRequired] bit NULL DEFAULT 0,
+    [ItemCode] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [TemplateID] bigint NULL DEFAULT 0,
+    [TemplateTitle] nvarchar(250) NULL,
     [UnitLabel] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'ConfigOptions') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [ConfigOptions] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'Del') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [Del] int NULL DEFAULT 0
@@ -3103,15 +2881,19 @@ IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'DisplayOrder') IS NULL ALTER T
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'EditDate') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'EditTime') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'EditUser') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'EiadaName') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [EiadaName] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'ExamNo') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [ExamNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'FieldKey') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [FieldKey] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'FieldKind') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [FieldKind] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'FieldLabel') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [FieldLabel] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'GroupName') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [GroupName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'IsRequired') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [IsRequired] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'ItemCode') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [ItemCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'TemplateID') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [TemplateID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'TemplateTitle') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [TemplateTitle] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'UnitLabel') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [UnitLabel] nvarchar(250) NULL
 
 --[TblLabResultValue]
@@ -3122,7 +2904,7 @@ IF OBJECT_ID(N'dbo.TblLabResultValue', N'U') IS NULL CREATE TABLE [dbo].[TblLabR
     [DisplayOrder] int NULL DEFAULT 0,
     [ExpectedText] nvarchar(max) NULL,
     [FieldKey] nvarchar(250) NULL,
-    [FieldKind] bigint NULL DEFAULT 0,
+    [FieldKind] nvarchar(250) NULL,
     [FieldLabel] nvarchar(250) NULL,
     [Filled] nvarchar(250) NULL,
     [GroupName] nvarchar(250) NULL,
@@ -3149,7 +2931,7 @@ IF COL_LENGTH(N'dbo.TblLabResultValue', N'Del') IS NULL ALTER TABLE [dbo].[TblLa
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'DisplayOrder') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [DisplayOrder] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'ExpectedText') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [ExpectedText] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'FieldKey') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [FieldKey] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblLabResultValue', N'FieldKind') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [FieldKind] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabResultValue', N'FieldKind') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [FieldKind] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'FieldLabel') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [FieldLabel] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'Filled') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [Filled] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'GroupName') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [GroupName] nvarchar(250) NULL
@@ -3257,8 +3039,8 @@ IF OBJECT_ID(N'dbo.TblLabSpecimen', N'U') IS NULL CREATE TABLE [dbo].[TblLabSpec
     [EditUser] bigint NULL DEFAULT 0,
     [EiadaNo] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [ReceivedAt] datetime NULL,
-    [RejectedAt] datetime NULL,
+    [ReceivedAt] datetime2(7) NULL,
+    [RejectedAt] datetime2(7) NULL,
     [RejectionReason] nvarchar(max) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -3280,8 +3062,8 @@ IF COL_LENGTH(N'dbo.TblLabSpecimen', N'EditTime') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'EditUser') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [EiadaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [FatoraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabSpecimen', N'ReceivedAt') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [ReceivedAt] datetime NULL
-IF COL_LENGTH(N'dbo.TblLabSpecimen', N'RejectedAt') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [RejectedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabSpecimen', N'ReceivedAt') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [ReceivedAt] datetime2(7) NULL
+IF COL_LENGTH(N'dbo.TblLabSpecimen', N'RejectedAt') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [RejectedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'RejectionReason') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [RejectionReason] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [SaveTime] time(7) NULL
@@ -3385,7 +3167,7 @@ IF COL_LENGTH(N'dbo.TblLabTubeType', N'TubeName') IS NULL ALTER TABLE [dbo].[Tbl
 
 --[TblMainDeviceClaim]
 IF OBJECT_ID(N'dbo.TblMainDeviceClaim', N'U') IS NULL CREATE TABLE [dbo].[TblMainDeviceClaim] (
-    [ClaimedUtc] datetime NULL,
+    [ClaimedUtc] datetime2(7) NULL,
     [DeviceFingerprint] nvarchar(250) NULL,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
@@ -3393,8 +3175,8 @@ IF OBJECT_ID(N'dbo.TblMainDeviceClaim', N'U') IS NULL CREATE TABLE [dbo].[TblMai
     [HostMode] nvarchar(250) NULL,
     [Id] tinyint NULL DEFAULT 0,
     [LastBackupState] bigint NULL DEFAULT 0,
-    [LastBackupUtc] datetime NULL,
-    [LastHeartbeatUtc] datetime NULL,
+    [LastBackupUtc] datetime2(7) NULL,
+    [LastHeartbeatUtc] datetime2(7) NULL,
     [LeaseUntilUtc] datetime NULL,
     [LicenseKind] bigint NULL DEFAULT 0,
     [MachineName] nvarchar(250) NULL,
@@ -3404,7 +3186,7 @@ IF OBJECT_ID(N'dbo.TblMainDeviceClaim', N'U') IS NULL CREATE TABLE [dbo].[TblMai
     [TakeoverRequestedBy] nvarchar(250) NULL,
     [TakeoverRequestedUtc] datetime NULL,
     [WorkersJson] nvarchar(max) NULL)
-IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'ClaimedUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [ClaimedUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'ClaimedUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [ClaimedUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'DeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [DeviceFingerprint] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [EditTime] time(7) NULL
@@ -3412,8 +3194,8 @@ IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'Generation') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'HostMode') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [HostMode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'Id') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [Id] tinyint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LastBackupState') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LastBackupState] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LastBackupUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LastBackupUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LastHeartbeatUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LastHeartbeatUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LastBackupUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LastBackupUtc] datetime2(7) NULL
+IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LastHeartbeatUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LastHeartbeatUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LeaseUntilUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LeaseUntilUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LicenseKind') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LicenseKind] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'MachineName') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [MachineName] nvarchar(250) NULL
@@ -3449,6 +3231,7 @@ IF OBJECT_ID(N'dbo.TblManufacturingBatchContribution', N'U') IS NULL CREATE TABL
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [OutputLineID] bigint NULL DEFAULT 0,
+    [Quantity] decimal(18,3) NULL DEFAULT 0,
     [RawLineID] bigint NULL DEFAULT 0,
     [RecipeLineID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'ActualBaseQuantity') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [ActualBaseQuantity] decimal(18,3) NULL DEFAULT 0
@@ -3456,6 +3239,7 @@ IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'ActualCost') IS NULL A
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'OutputLineID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [OutputLineID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'Quantity') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [Quantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'RawLineID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [RawLineID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'RecipeLineID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [RecipeLineID] bigint NULL DEFAULT 0
 
@@ -3545,14 +3329,14 @@ IF OBJECT_ID(N'dbo.TblManufacturingOperationAudit', N'U') IS NULL CREATE TABLE [
     [BeforeSnapshot] nvarchar(250) NULL,
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [OccurredAt] datetime NULL,
+    [OccurredAt] datetime2(7) NULL,
     [Operation] nvarchar(16) NULL,
     [UserID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'AfterSnapshot') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [AfterSnapshot] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'BeforeSnapshot') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [BeforeSnapshot] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [FatoraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'OccurredAt') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [OccurredAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'OccurredAt') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [OccurredAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'Operation') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [Operation] nvarchar(16) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'UserID') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [UserID] bigint NULL DEFAULT 0
 
@@ -3562,9 +3346,9 @@ IF OBJECT_ID(N'dbo.TblManufacturingReviewOccurrence', N'U') IS NULL CREATE TABLE
     [CreatedAt] datetime2 NULL,
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [ReadAt] datetime NULL,
+    [ReadAt] datetime2(7) NULL,
     [ReasonCodes] nvarchar(250) NULL,
-    [RecipientDoneAt] datetime NULL,
+    [RecipientDoneAt] datetime2(7) NULL,
     [ReminderID] bigint NULL DEFAULT 0,
     [RequestedBy] nvarchar(250) NULL,
     [SourceRevision] nvarchar(250) NULL,
@@ -3572,9 +3356,9 @@ IF OBJECT_ID(N'dbo.TblManufacturingReviewOccurrence', N'U') IS NULL CREATE TABLE
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'CreatedAt') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [CreatedAt] datetime2 NULL
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [FatoraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'ReadAt') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [ReadAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'ReadAt') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [ReadAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'ReasonCodes') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [ReasonCodes] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'RecipientDoneAt') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [RecipientDoneAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'RecipientDoneAt') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [RecipientDoneAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'ReminderID') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [ReminderID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'RequestedBy') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [RequestedBy] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'SourceRevision') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [SourceRevision] nvarchar(250) NULL
@@ -3585,18 +3369,38 @@ IF OBJECT_ID(N'dbo.TblManufacturingSourceRevision', N'U') IS NULL CREATE TABLE [
     [RevisionID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ChildDocumentType] bigint NULL DEFAULT 0,
     [ChildFatoraID] bigint NULL DEFAULT 0,
+    [CreatedAt] datetime2(7) NULL,
+    [CreatedBy] bigint NULL DEFAULT 0,
+    [CreateKey] nvarchar(64) NULL,
     [LogicalOrderMovementID] bigint NULL DEFAULT 0,
     [ParentDocumentType] bigint NULL DEFAULT 0,
     [ParentFatoraID] bigint NULL DEFAULT 0,
+    [ParentSnapshot] nvarchar(max) NULL,
     [RootDocumentType] bigint NULL DEFAULT 0,
     [RootFatoraID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ChildDocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ChildDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ChildFatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ChildFatoraID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'CreatedAt') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [CreatedAt] datetime2(7) NULL
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'CreatedBy') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [CreatedBy] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'CreateKey') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [CreateKey] nvarchar(64) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'LogicalOrderMovementID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [LogicalOrderMovementID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ParentDocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ParentDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ParentFatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ParentFatoraID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ParentSnapshot') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ParentSnapshot] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'RootDocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [RootDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'RootFatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [RootFatoraID] bigint NULL DEFAULT 0
+
+--[TblManufacturingSourceRevisionRow]
+IF OBJECT_ID(N'dbo.TblManufacturingSourceRevisionRow', N'U') IS NULL CREATE TABLE [dbo].[TblManufacturingSourceRevisionRow] (
+    [RevisionRowID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ChildMovementID] bigint NULL DEFAULT 0,
+    [LogicalOrderMovementID] bigint NULL DEFAULT 0,
+    [ParentMovementID] bigint NULL DEFAULT 0,
+    [RevisionID] bigint NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevisionRow', N'ChildMovementID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevisionRow] ADD [ChildMovementID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevisionRow', N'LogicalOrderMovementID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevisionRow] ADD [LogicalOrderMovementID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevisionRow', N'ParentMovementID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevisionRow] ADD [ParentMovementID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevisionRow', N'RevisionID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevisionRow] ADD [RevisionID] bigint NULL DEFAULT 0
 
 --[TblMarbleAccrual]
 IF OBJECT_ID(N'dbo.TblMarbleAccrual', N'U') IS NULL CREATE TABLE [dbo].[TblMarbleAccrual] (
@@ -3641,6 +3445,9 @@ IF OBJECT_ID(N'dbo.TblMarbleCutWage', N'U') IS NULL CREATE TABLE [dbo].[TblMarbl
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [GroupID] bigint NULL DEFAULT 0,
     [ItemNisbaID] bigint NULL DEFAULT 0,
@@ -3648,6 +3455,7 @@ IF OBJECT_ID(N'dbo.TblMarbleCutWage', N'U') IS NULL CREATE TABLE [dbo].[TblMarbl
     [NetMaterialCurrency] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
     [TechnicianName] nvarchar(250) NULL,
     [TechnicianTreeID] bigint NULL DEFAULT 0,
     [WageBase] decimal(18,3) NULL DEFAULT 0,
@@ -3660,6 +3468,9 @@ IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'DeleteDate') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [DeleteUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [DocumentType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [EditDate] date NULL
+IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [EditTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'EditUser') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'GroupID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [GroupID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'ItemNisbaID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [ItemNisbaID] bigint NULL DEFAULT 0
@@ -3667,6 +3478,7 @@ IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'MaterialLineID') IS NULL ALTER TABLE [d
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'NetMaterialCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [NetMaterialCurrency] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'TechnicianName') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [TechnicianName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'TechnicianTreeID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [TechnicianTreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'WageBase') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [WageBase] decimal(18,3) NULL DEFAULT 0
@@ -3681,7 +3493,7 @@ IF OBJECT_ID(N'dbo.TblMarbleDailyWage', N'U') IS NULL CREATE TABLE [dbo].[TblMar
     [AmountCurrency] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
-    [DayCount] bigint NULL DEFAULT 0,
+    [DayCount] int NULL DEFAULT 0,
     [DayRate] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [ExpenseTreeID] bigint NULL DEFAULT 0,
@@ -3700,7 +3512,7 @@ IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'AmountBase') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'AmountCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [AmountCurrency] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'CurrID') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [CurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'CurrSarf') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [CurrSarf] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'DayCount') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [DayCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'DayCount') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [DayCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'DayRate') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [DayRate] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'Del') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'ExpenseTreeID') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [ExpenseTreeID] bigint NULL DEFAULT 0
@@ -3731,12 +3543,12 @@ IF OBJECT_ID(N'dbo.TblMarbleGroup', N'U') IS NULL CREATE TABLE [dbo].[TblMarbleG
     [LengthCm] decimal(18,3) NULL DEFAULT 0,
     [MaterialLineID] bigint NULL DEFAULT 0,
     [ParcelReference] nvarchar(250) NULL,
-    [PieceCount] bigint NULL DEFAULT 0,
+    [PieceCount] int NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [SketchMarkup] nvarchar(250) NULL,
-    [SourceBarcodeID] decimal(18,3) NULL DEFAULT 0,
+    [SourceBarcodeID] bigint NULL DEFAULT 0,
     [ThicknessCm] nvarchar(250) NULL,
     [Version] nvarchar(250) NULL,
     [WidthCm] decimal(18,3) NULL DEFAULT 0)
@@ -3753,18 +3565,19 @@ IF COL_LENGTH(N'dbo.TblMarbleGroup', N'GroupID') IS NULL ALTER TABLE [dbo].[TblM
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'LengthCm') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [LengthCm] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'MaterialLineID') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [MaterialLineID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'ParcelReference') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [ParcelReference] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblMarbleGroup', N'PieceCount') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [PieceCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleGroup', N'PieceCount') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [PieceCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SketchMarkup') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SketchMarkup] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SourceBarcodeID') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SourceBarcodeID] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SourceBarcodeID') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SourceBarcodeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'ThicknessCm') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [ThicknessCm] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'Version') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [Version] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'WidthCm') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [WidthCm] decimal(18,3) NULL DEFAULT 0
 
 --[TblMarbleOperation]
 IF OBJECT_ID(N'dbo.TblMarbleOperation', N'U') IS NULL CREATE TABLE [dbo].[TblMarbleOperation] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Category] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
@@ -3775,9 +3588,11 @@ IF OBJECT_ID(N'dbo.TblMarbleOperation', N'U') IS NULL CREATE TABLE [dbo].[TblMar
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [FatoraHarakaID] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [GroupID] bigint NULL DEFAULT 0,
     [InvoiceLineID] bigint NULL DEFAULT 0,
+    [ItemNisbaID] bigint NULL DEFAULT 0,
     [ManualSalesQuantity] decimal(18,3) NULL DEFAULT 0,
     [ManualWageQuantity] decimal(18,3) NULL DEFAULT 0,
     [NetServiceCurrency] decimal(18,3) NULL DEFAULT 0,
@@ -3811,9 +3626,11 @@ IF COL_LENGTH(N'dbo.TblMarbleOperation', N'Edges') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'EditUser') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleOperation', N'FatoraHarakaID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [FatoraHarakaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'GroupID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [GroupID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'InvoiceLineID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [InvoiceLineID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleOperation', N'ItemNisbaID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [ItemNisbaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'ManualSalesQuantity') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [ManualSalesQuantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'ManualWageQuantity') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [ManualWageQuantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'NetServiceCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [NetServiceCurrency] decimal(18,3) NULL DEFAULT 0
@@ -4034,7 +3851,7 @@ IF OBJECT_ID(N'dbo.TblMedicalNursingNote', N'U') IS NULL CREATE TABLE [dbo].[Tbl
     [BloodPressure] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [EnterNo] bigint NULL DEFAULT 0,
-    [NoteAt] datetime NULL,
+    [NoteAt] datetime2(7) NULL,
     [NoteText] nvarchar(max) NULL,
     [NurseUser] nvarchar(250) NULL,
     [Oxygen] nvarchar(250) NULL,
@@ -4048,7 +3865,7 @@ IF OBJECT_ID(N'dbo.TblMedicalNursingNote', N'U') IS NULL CREATE TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'BloodPressure') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [BloodPressure] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'Del') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'EnterNo') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [EnterNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'NoteAt') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [NoteAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'NoteAt') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [NoteAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'NoteText') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [NoteText] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'NurseUser') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [NurseUser] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'Oxygen') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [Oxygen] nvarchar(250) NULL
@@ -4245,20 +4062,21 @@ IF COL_LENGTH(N'dbo.TblMedicalSpecialtyModule', N'SortOrder') IS NULL ALTER TABL
 
 --[TblMedicalTextTemplate]
 IF OBJECT_ID(N'dbo.TblMedicalTextTemplate', N'U') IS NULL CREATE TABLE [dbo].[TblMedicalTextTemplate] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [IsDoctorTemplate] bit NULL DEFAULT 0,
     [IsFavorite] bit NULL DEFAULT 0,
     [LastUseDate] datetime NULL,
-    [UseCount] bit NULL DEFAULT 0)
+    [UseCount] int NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'EditUser') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'IsDoctorTemplate') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [IsDoctorTemplate] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'IsFavorite') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [IsFavorite] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'LastUseDate') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [LastUseDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'UseCount') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [UseCount] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'UseCount') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [UseCount] int NULL DEFAULT 0
 
 --[TblNisba]
 IF OBJECT_ID(N'dbo.TblNisba', N'U') IS NULL CREATE TABLE [dbo].[TblNisba] (
@@ -4427,7 +4245,7 @@ IF OBJECT_ID(N'dbo.TblPartyLink', N'U') IS NULL CREATE TABLE [dbo].[TblPartyLink
     [EditUser] bigint NULL DEFAULT 0,
     [IsCurrent] bit NULL DEFAULT 0,
     [PartyID] bigint NULL DEFAULT 0,
-    [PartyType] bigint NULL DEFAULT 0,
+    [PartyType] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -4442,7 +4260,7 @@ IF COL_LENGTH(N'dbo.TblPartyLink', N'EditTime') IS NULL ALTER TABLE [dbo].[TblPa
 IF COL_LENGTH(N'dbo.TblPartyLink', N'EditUser') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPartyLink', N'IsCurrent') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [IsCurrent] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPartyLink', N'PartyID') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [PartyID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblPartyLink', N'PartyType') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [PartyType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPartyLink', N'PartyType') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [PartyType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPartyLink', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblPartyLink', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblPartyLink', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblPartyLink] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -4556,14 +4374,22 @@ IF OBJECT_ID(N'dbo.TblPatientProblemList', N'U') IS NULL CREATE TABLE [dbo].[Tbl
     [CurrentTreatment] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [Notes] nvarchar(max) NULL,
+    [OnsetDate] datetime NULL,
     [ProblemName] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
     [Severity] varchar(20) NULL,
     [SickNo] bigint NULL DEFAULT 0,
     [Status] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'CurrentTreatment') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [CurrentTreatment] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'Del') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'Notes') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [Notes] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblPatientProblemList', N'OnsetDate') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [OnsetDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'ProblemName') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [ProblemName] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblPatientProblemList', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [SaveDate] date NULL
+IF COL_LENGTH(N'dbo.TblPatientProblemList', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblPatientProblemList', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'Severity') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [Severity] varchar(20) NULL
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'SickNo') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [SickNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'Status') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [Status] nvarchar(250) NULL
@@ -4579,11 +4405,11 @@ IF OBJECT_ID(N'dbo.TblPresDuration', N'U') IS NULL CREATE TABLE [dbo].[TblPresDu
     [Del] int NULL DEFAULT 0,
     [Duration] nvarchar(250) NULL,
     [DurationCode] nvarchar(250) NULL,
-    [DurationDays] bigint NULL DEFAULT 0)
+    [DurationDays] int NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblPresDuration', N'Del') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresDuration', N'Duration') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [Duration] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPresDuration', N'DurationCode') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [DurationCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblPresDuration', N'DurationDays') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [DurationDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPresDuration', N'DurationDays') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [DurationDays] int NULL DEFAULT 0
 
 --[TblPresFrquency]
 IF OBJECT_ID(N'dbo.TblPresFrquency', N'U') IS NULL CREATE TABLE [dbo].[TblPresFrquency] (
@@ -4607,8 +4433,10 @@ IF COL_LENGTH(N'dbo.TblPresFrquency', N'TimesPerDay') IS NULL ALTER TABLE [dbo].
 
 --[TblPresName]
 IF OBJECT_ID(N'dbo.TblPresName', N'U') IS NULL CREATE TABLE [dbo].[TblPresName] (
+    [Del] int NULL DEFAULT 0,
     [MedicationId] bigint NULL DEFAULT 0,
     [MedicationName] nvarchar(250) NULL)
+IF COL_LENGTH(N'dbo.TblPresName', N'Del') IS NULL ALTER TABLE [dbo].[TblPresName] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresName', N'MedicationId') IS NULL ALTER TABLE [dbo].[TblPresName] ADD [MedicationId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresName', N'MedicationName') IS NULL ALTER TABLE [dbo].[TblPresName] ADD [MedicationName] nvarchar(250) NULL
 
@@ -4632,7 +4460,7 @@ IF OBJECT_ID(N'dbo.TblPresVisit', N'U') IS NULL CREATE TABLE [dbo].[TblPresVisit
     [MedicationId] bigint NULL DEFAULT 0,
     [MedicationName] nvarchar(250) NULL,
     [PrescriptionID] bigint NULL DEFAULT 0,
-    [PresDurationDays] bigint NULL DEFAULT 0,
+    [PresDurationDays] int NULL DEFAULT 0,
     [PresFrequencyCode] nvarchar(250) NULL,
     [PresItemID] bigint NULL DEFAULT 0,
     [PresLineKey] uniqueidentifier NULL,
@@ -4653,7 +4481,7 @@ IF COL_LENGTH(N'dbo.TblPresVisit', N'Frquency') IS NULL ALTER TABLE [dbo].[TblPr
 IF COL_LENGTH(N'dbo.TblPresVisit', N'MedicationId') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [MedicationId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresVisit', N'MedicationName') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [MedicationName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PrescriptionID') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PrescriptionID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblPresVisit', N'PresDurationDays') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresDurationDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPresVisit', N'PresDurationDays') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresDurationDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PresFrequencyCode') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresFrequencyCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PresItemID') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PresLineKey') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresLineKey] uniqueidentifier NULL
@@ -4696,7 +4524,7 @@ IF OBJECT_ID(N'dbo.TblPriceExam', N'U') IS NULL CREATE TABLE [dbo].[TblPriceExam
     [DocNisba] nvarchar(250) NULL,
     [EiadaNo] bigint NULL DEFAULT 0,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
-    [ExamCount] bigint NULL DEFAULT 0,
+    [ExamCount] int NULL DEFAULT 0,
     [ExamMelsavel] nvarchar(250) NULL,
     [ExamNo] bigint NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
@@ -4711,7 +4539,7 @@ IF COL_LENGTH(N'dbo.TblPriceExam', N'DeleteUser') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblPriceExam', N'DocNisba') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [DocNisba] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPriceExam', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [EiadaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPriceExam', N'EiadaTypeNo') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [EiadaTypeNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblPriceExam', N'ExamCount') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ExamCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPriceExam', N'ExamCount') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ExamCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPriceExam', N'ExamMelsavel') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ExamMelsavel] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPriceExam', N'ExamNo') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ExamNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPriceExam', N'ItemID') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ItemID] bigint NULL DEFAULT 0
@@ -4788,7 +4616,7 @@ IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSet
     [defult_curr] nvarchar(250) NULL,
     [DefultUnity] int NULL DEFAULT 0,
     [DeskSlimmingEnabled] bit NULL DEFAULT 0,
-    [DesktopOfflineMaxDays] bigint NULL DEFAULT 0,
+    [DesktopOfflineMaxDays] int NULL DEFAULT 0,
     [DesktopOfflineMirrorPath] nvarchar(250) NULL,
     [DesktopOfflineOnLoss] nvarchar(250) NULL,
     [DocumentClassificationEnabled] bit NULL,
@@ -4851,7 +4679,7 @@ IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSet
     [SendDiagnosticsToSila] bit NULL DEFAULT 0,
     [SendDiagnosticsToVelrato] bit NULL,
     [ServiceJobsEnabled] bit NULL DEFAULT 0,
-    [ServiceJobWaitSeconds] bigint NULL DEFAULT 0,
+    [ServiceJobWaitSeconds] int NULL DEFAULT 0,
     [SetMandobSarNisbaPay] bit NULL DEFAULT 0,
     [SetNisbaTreeByFatora] bit NULL DEFAULT 0,
     [ShowAlbaad] int NULL DEFAULT 0,
@@ -4943,7 +4771,7 @@ IF COL_LENGTH(N'dbo.TblProgSetting', N'DecimalsRate') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblProgSetting', N'defult_curr') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [defult_curr] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DefultUnity') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DefultUnity] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DeskSlimmingEnabled') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DeskSlimmingEnabled] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'DesktopOfflineMaxDays') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DesktopOfflineMaxDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'DesktopOfflineMaxDays') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DesktopOfflineMaxDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DesktopOfflineMirrorPath') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DesktopOfflineMirrorPath] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DesktopOfflineOnLoss') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DesktopOfflineOnLoss] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DocumentClassificationEnabled') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DocumentClassificationEnabled] bit NULL
@@ -5006,7 +4834,7 @@ IF COL_LENGTH(N'dbo.TblProgSetting', N'SearchWithOutEnter') IS NULL ALTER TABLE 
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SendDiagnosticsToSila') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SendDiagnosticsToSila] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SendDiagnosticsToVelrato') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SendDiagnosticsToVelrato] bit NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ServiceJobsEnabled') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ServiceJobsEnabled] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'ServiceJobWaitSeconds') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ServiceJobWaitSeconds] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'ServiceJobWaitSeconds') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ServiceJobWaitSeconds] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SetMandobSarNisbaPay') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SetMandobSarNisbaPay] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SetNisbaTreeByFatora') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SetNisbaTreeByFatora] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ShowAlbaad') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ShowAlbaad] int NULL DEFAULT 0
@@ -5075,6 +4903,7 @@ IF OBJECT_ID(N'dbo.TblProject', N'U') IS NULL CREATE TABLE [dbo].[TblProject] (
     [EditUser] bigint NULL DEFAULT 0,
     [EstimatedCost] decimal(18,3) NULL DEFAULT 0,
     [HideProject] bit NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
     [ProjectDetails] nvarchar(max) NULL,
     [ProjectName] nvarchar(250) NULL,
     [ProjectNo] bigint NULL DEFAULT 0,
@@ -5099,6 +4928,7 @@ IF COL_LENGTH(N'dbo.TblProject', N'EditTime') IS NULL ALTER TABLE [dbo].[TblProj
 IF COL_LENGTH(N'dbo.TblProject', N'EditUser') IS NULL ALTER TABLE [dbo].[TblProject] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProject', N'EstimatedCost') IS NULL ALTER TABLE [dbo].[TblProject] ADD [EstimatedCost] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProject', N'HideProject') IS NULL ALTER TABLE [dbo].[TblProject] ADD [HideProject] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProject', N'Name') IS NULL ALTER TABLE [dbo].[TblProject] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProject', N'ProjectDetails') IS NULL ALTER TABLE [dbo].[TblProject] ADD [ProjectDetails] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblProject', N'ProjectName') IS NULL ALTER TABLE [dbo].[TblProject] ADD [ProjectName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProject', N'ProjectNo') IS NULL ALTER TABLE [dbo].[TblProject] ADD [ProjectNo] bigint NULL DEFAULT 0
@@ -5119,6 +4949,7 @@ IF OBJECT_ID(N'dbo.TblProjectItem', N'U') IS NULL CREATE TABLE [dbo].[TblProject
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [HideItem] bit NULL DEFAULT 0,
+    [ItemCount] int NULL DEFAULT 0,
     [ItemName] nvarchar(max) NULL,
     [ItemNo] nvarchar(250) NULL,
     [LastAlertThreshold] decimal(18,3) NULL DEFAULT 0,
@@ -5137,6 +4968,7 @@ IF COL_LENGTH(N'dbo.TblProjectItem', N'EditDate') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblProjectItem', N'EditTime') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblProjectItem', N'EditUser') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProjectItem', N'HideItem') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [HideItem] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProjectItem', N'ItemCount') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [ItemCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProjectItem', N'ItemName') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [ItemName] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblProjectItem', N'ItemNo') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [ItemNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProjectItem', N'LastAlertThreshold') IS NULL ALTER TABLE [dbo].[TblProjectItem] ADD [LastAlertThreshold] decimal(18,3) NULL DEFAULT 0
@@ -5151,7 +4983,7 @@ IF COL_LENGTH(N'dbo.TblProjectItem', N'SortOrder') IS NULL ALTER TABLE [dbo].[Tb
 --[TblPurchaseVariance]
 IF OBJECT_ID(N'dbo.TblPurchaseVariance', N'U') IS NULL CREATE TABLE [dbo].[TblPurchaseVariance] (
     [VarianceID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AcceptedAt] datetime NULL,
+    [AcceptedAt] datetime2(7) NULL,
     [AcceptedBy] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
@@ -5178,7 +5010,7 @@ IF OBJECT_ID(N'dbo.TblPurchaseVariance', N'U') IS NULL CREATE TABLE [dbo].[TblPu
     [TolerancePercent] decimal(18,3) NULL DEFAULT 0,
     [VarianceKind] bigint NULL DEFAULT 0,
     [WithinTolerance] decimal(18,3) NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'AcceptedAt') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [AcceptedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'AcceptedAt') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [AcceptedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'AcceptedBy') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [AcceptedBy] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'Del') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [DeleteDate] date NULL
@@ -5209,6 +5041,7 @@ IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'WithinTolerance') IS NULL ALTER TABL
 --[TblQaid]
 IF OBJECT_ID(N'dbo.TblQaid', N'U') IS NULL CREATE TABLE [dbo].[TblQaid] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Amount] decimal(18,3) NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [Curr] nvarchar(250) NULL,
     [CurrCost] decimal(18,3) NULL DEFAULT 0,
@@ -5226,6 +5059,7 @@ IF OBJECT_ID(N'dbo.TblQaid', N'U') IS NULL CREATE TABLE [dbo].[TblQaid] (
     [EnterNo] bigint NULL DEFAULT 0,
     [GarmetraAmalHarakaType] bigint NULL DEFAULT 0,
     [GarmetraAmalID] bigint NULL DEFAULT 0,
+    [LineCount] bigint NULL DEFAULT 0,
     [LineDate] datetime NULL,
     [ma] decimal(18,3) NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
@@ -5239,6 +5073,7 @@ IF OBJECT_ID(N'dbo.TblQaid', N'U') IS NULL CREATE TABLE [dbo].[TblQaid] (
     [SilaLineOrder] bigint NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblQaid', N'Amount') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [Amount] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'BranchID') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'Curr') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [Curr] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblQaid', N'CurrCost') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [CurrCost] decimal(18,3) NULL DEFAULT 0
@@ -5256,6 +5091,7 @@ IF COL_LENGTH(N'dbo.TblQaid', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblQaid] AD
 IF COL_LENGTH(N'dbo.TblQaid', N'EnterNo') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [EnterNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'GarmetraAmalHarakaType') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [GarmetraAmalHarakaType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'GarmetraAmalID') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [GarmetraAmalID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblQaid', N'LineCount') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [LineCount] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'LineDate') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [LineDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblQaid', N'ma') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [ma] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaid', N'Note') IS NULL ALTER TABLE [dbo].[TblQaid] ADD [Note] nvarchar(max) NULL
@@ -5287,6 +5123,7 @@ IF OBJECT_ID(N'dbo.TblQaidNo', N'U') IS NULL CREATE TABLE [dbo].[TblQaidNo] (
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
     [IsQaidFirst] bit NULL DEFAULT 0,
     [IsQaidLast] bigint NULL DEFAULT 0,
     [KeyId] bigint NULL DEFAULT 0,
@@ -5319,6 +5156,7 @@ IF COL_LENGTH(N'dbo.TblQaidNo', N'DocumentWait') IS NULL ALTER TABLE [dbo].[TblQ
 IF COL_LENGTH(N'dbo.TblQaidNo', N'EditDate') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'EditTime') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'EditUser') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblQaidNo', N'Family') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [Family] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'IsQaidFirst') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [IsQaidFirst] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'IsQaidLast') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [IsQaidLast] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'KeyId') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [KeyId] bigint NULL DEFAULT 0
@@ -5346,11 +5184,11 @@ IF OBJECT_ID(N'dbo.TblReminder', N'U') IS NULL CREATE TABLE [dbo].[TblReminder] 
     [ChStoreOrders] bit NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [EventAt] datetime NULL,
-    [FireAt] datetime NULL,
+    [FireAt] datetime2(7) NULL,
     [GroupNo] bigint NULL DEFAULT 0,
-    [LeadMinutes] bigint NULL DEFAULT 0,
-    [RecipientDoneAt] datetime NULL,
-    [RecipientReadAt] datetime NULL,
+    [LeadMinutes] int NULL DEFAULT 0,
+    [RecipientDoneAt] datetime2(7) NULL,
+    [RecipientReadAt] datetime2(7) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -5367,11 +5205,11 @@ IF COL_LENGTH(N'dbo.TblReminder', N'AlertText') IS NULL ALTER TABLE [dbo].[TblRe
 IF COL_LENGTH(N'dbo.TblReminder', N'ChStoreOrders') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [ChStoreOrders] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblReminder', N'Del') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblReminder', N'EventAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [EventAt] datetime NULL
-IF COL_LENGTH(N'dbo.TblReminder', N'FireAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [FireAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblReminder', N'FireAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [FireAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'GroupNo') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [GroupNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblReminder', N'LeadMinutes') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [LeadMinutes] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblReminder', N'RecipientDoneAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [RecipientDoneAt] datetime NULL
-IF COL_LENGTH(N'dbo.TblReminder', N'RecipientReadAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [RecipientReadAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblReminder', N'LeadMinutes') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [LeadMinutes] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblReminder', N'RecipientDoneAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [RecipientDoneAt] datetime2(7) NULL
+IF COL_LENGTH(N'dbo.TblReminder', N'RecipientReadAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [RecipientReadAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -5413,7 +5251,7 @@ IF OBJECT_ID(N'dbo.TblRfqQuote', N'U') IS NULL CREATE TABLE [dbo].[TblRfqQuote] 
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [ID] bigint NULL DEFAULT 0,
-    [LeadDays] bigint NULL DEFAULT 0,
+    [LeadDays] int NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [PaymentTerms] nvarchar(250) NULL,
     [RfqDocType] bigint NULL DEFAULT 0,
@@ -5430,7 +5268,7 @@ IF COL_LENGTH(N'dbo.TblRfqQuote', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblR
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [DeleteUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'ID') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [ID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblRfqQuote', N'LeadDays') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [LeadDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblRfqQuote', N'LeadDays') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [LeadDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'Note') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'PaymentTerms') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [PaymentTerms] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'RfqDocType') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [RfqDocType] bigint NULL DEFAULT 0
@@ -5547,7 +5385,8 @@ IF OBJECT_ID(N'dbo.TblScanner', N'U') IS NULL CREATE TABLE [dbo].[TblScanner] (
     [MedicalServiceID] uniqueidentifier NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
-    [SaveUser] bigint NULL DEFAULT 0)
+    [SaveUser] bigint NULL DEFAULT 0,
+    [ScanType] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblScanner', N'Del') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblScanner', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblScanner', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [DeleteTime] time(7) NULL
@@ -5563,6 +5402,7 @@ IF COL_LENGTH(N'dbo.TblScanner', N'MedicalServiceID') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblScanner', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblScanner', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblScanner', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [SaveUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblScanner', N'ScanType') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [ScanType] bigint NULL DEFAULT 0
 
 --[TblSerialNumber]
 IF OBJECT_ID(N'dbo.TblSerialNumber', N'U') IS NULL CREATE TABLE [dbo].[TblSerialNumber] (
@@ -5570,14 +5410,14 @@ IF OBJECT_ID(N'dbo.TblSerialNumber', N'U') IS NULL CREATE TABLE [dbo].[TblSerial
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [ItemIDNumber] bigint NULL DEFAULT 0,
-    [SerialItemID] nvarchar(250) NULL,
+    [SerialItemID] bigint NULL DEFAULT 0,
     [SerialKmiaPay] decimal(18,3) NULL DEFAULT 0,
     [SerialKmiaShra] decimal(18,3) NULL DEFAULT 0,
     [SerialNumber] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'ItemIDNumber') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [ItemIDNumber] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialItemID') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialItemID] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialItemID') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialKmiaPay') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialKmiaPay] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialKmiaShra') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialKmiaShra] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialNumber') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialNumber] nvarchar(250) NULL
@@ -5626,7 +5466,7 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [FatoraEntajStoreID] bigint NULL DEFAULT 0,
     [FatoraMandobSarNisba] decimal(18,3) NULL DEFAULT 0,
     [FatoraNaqdyAjel] nvarchar(250) NULL,
-    [FatoraSarType] bigint NULL DEFAULT 0,
+    [FatoraSarType] nvarchar(250) NULL,
     [FatoraStoreID] bigint NULL DEFAULT 0,
     [FatoraTreeCostID] bigint NULL DEFAULT 0,
     [FatoraTreeID_Mandob] bigint NULL DEFAULT 0,
@@ -5635,8 +5475,11 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [IsMainBranch] bit NULL DEFAULT 0,
     [IsQaidFirst] bit NULL DEFAULT 0,
     [KhazenaID] bigint NULL DEFAULT 0,
+    [KmiaPay] decimal(18,3) NULL DEFAULT 0,
+    [KmiaShra] decimal(18,3) NULL DEFAULT 0,
     [LoanTo] nvarchar(250) NULL,
-    [LoanUtc] datetime NULL,
+    [LoanUtc] datetime2(7) NULL,
+    [Name] nvarchar(250) NULL,
     [NewAfterSave] bit NULL DEFAULT 0,
     [NextNumber] bigint NULL DEFAULT 0,
     [NumberPadding] nvarchar(250) NULL,
@@ -5647,7 +5490,8 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [OpeningCash] decimal(18,3) NULL DEFAULT 0,
     [OrderWorkflow] decimal(18,3) NULL DEFAULT 0,
     [Padding] nvarchar(250) NULL,
-    [PaperType] bigint NULL DEFAULT 0,
+    [PaperType] nvarchar(250) NULL,
+    [Prefix] nvarchar(250) NULL,
     [PrintAfterSave] bit NULL DEFAULT 0,
     [PrintFatoraDirect] bit NULL DEFAULT 0,
     [PrintFatoraTaslem] decimal(18,3) NULL DEFAULT 0,
@@ -5695,7 +5539,7 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [TreeID_TotalShra] bigint NULL DEFAULT 0,
     [UserName] nvarchar(250) NULL,
     [UserNo] bigint NULL DEFAULT 0,
-    [WelvezoHajezType] bigint NULL DEFAULT 0,
+    [WelvezoHajezType] nvarchar(250) NULL,
     [Yearly] nvarchar(250) NULL,
     [YearNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblSheet', N'AllowFatoraItemGroupSheet') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [AllowFatoraItemGroupSheet] bit NULL DEFAULT 0
@@ -5739,7 +5583,7 @@ IF COL_LENGTH(N'dbo.TblSheet', N'FatoraCurrID') IS NULL ALTER TABLE [dbo].[TblSh
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraEntajStoreID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraEntajStoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraMandobSarNisba') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraMandobSarNisba] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraNaqdyAjel') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraNaqdyAjel] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSheet', N'FatoraSarType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraSarType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'FatoraSarType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraSarType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraStoreID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraStoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraTreeCostID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraTreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraTreeID_Mandob') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraTreeID_Mandob] bigint NULL DEFAULT 0
@@ -5748,8 +5592,11 @@ IF COL_LENGTH(N'dbo.TblSheet', N'ID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [
 IF COL_LENGTH(N'dbo.TblSheet', N'IsMainBranch') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [IsMainBranch] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'IsQaidFirst') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [IsQaidFirst] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'KhazenaID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [KhazenaID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'KmiaPay') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [KmiaPay] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'KmiaShra') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [KmiaShra] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'LoanTo') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [LoanTo] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSheet', N'LoanUtc') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [LoanUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'LoanUtc') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [LoanUtc] datetime2(7) NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'Name') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'NewAfterSave') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NewAfterSave] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'NextNumber') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NextNumber] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'NumberPadding') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberPadding] nvarchar(250) NULL
@@ -5760,7 +5607,8 @@ IF COL_LENGTH(N'dbo.TblSheet', N'OpeningBank') IS NULL ALTER TABLE [dbo].[TblShe
 IF COL_LENGTH(N'dbo.TblSheet', N'OpeningCash') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OpeningCash] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'OrderWorkflow') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OrderWorkflow] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'Padding') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Padding] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSheet', N'PaperType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PaperType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'PaperType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PaperType] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'Prefix') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Prefix] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'PrintAfterSave') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintAfterSave] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'PrintFatoraDirect') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintFatoraDirect] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'PrintFatoraTaslem') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintFatoraTaslem] decimal(18,3) NULL DEFAULT 0
@@ -5808,14 +5656,16 @@ IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_TotalPay') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_TotalShra') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_TotalShra] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'UserName') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [UserName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'UserNo') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [UserNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'WelvezoHajezType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [WelvezoHajezType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'WelvezoHajezType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [WelvezoHajezType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'Yearly') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Yearly] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'YearNo') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [YearNo] bigint NULL DEFAULT 0
 
 --[TblShippingCompany]
 IF OBJECT_ID(N'dbo.TblShippingCompany', N'U') IS NULL CREATE TABLE [dbo].[TblShippingCompany] (
+    [Del] int NULL DEFAULT 0,
     [ShippingComID] bigint NULL DEFAULT 0,
     [ShippingComName] nvarchar(250) NULL)
+IF COL_LENGTH(N'dbo.TblShippingCompany', N'Del') IS NULL ALTER TABLE [dbo].[TblShippingCompany] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblShippingCompany', N'ShippingComID') IS NULL ALTER TABLE [dbo].[TblShippingCompany] ADD [ShippingComID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblShippingCompany', N'ShippingComName') IS NULL ALTER TABLE [dbo].[TblShippingCompany] ADD [ShippingComName] nvarchar(250) NULL
 
@@ -5831,7 +5681,7 @@ IF OBJECT_ID(N'dbo.TblSick', N'U') IS NULL CREATE TABLE [dbo].[TblSick] (
     [AgeMonths] nvarchar(250) NULL,
     [BirthDate] datetime NULL,
     [BloodGroup] nvarchar(250) NULL,
-    [CardType] bigint NULL DEFAULT 0,
+    [CardType] nvarchar(250) NULL,
     [ChCompany] bit NULL DEFAULT 0,
     [ChPrivate] bit NULL DEFAULT 0,
     [ComNo] bigint NULL DEFAULT 0,
@@ -5861,7 +5711,7 @@ IF OBJECT_ID(N'dbo.TblSick', N'U') IS NULL CREATE TABLE [dbo].[TblSick] (
 IF COL_LENGTH(N'dbo.TblSick', N'AgeMonths') IS NULL ALTER TABLE [dbo].[TblSick] ADD [AgeMonths] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSick', N'BirthDate') IS NULL ALTER TABLE [dbo].[TblSick] ADD [BirthDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblSick', N'BloodGroup') IS NULL ALTER TABLE [dbo].[TblSick] ADD [BloodGroup] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSick', N'CardType') IS NULL ALTER TABLE [dbo].[TblSick] ADD [CardType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSick', N'CardType') IS NULL ALTER TABLE [dbo].[TblSick] ADD [CardType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSick', N'ChCompany') IS NULL ALTER TABLE [dbo].[TblSick] ADD [ChCompany] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSick', N'ChPrivate') IS NULL ALTER TABLE [dbo].[TblSick] ADD [ChPrivate] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSick', N'ComNo') IS NULL ALTER TABLE [dbo].[TblSick] ADD [ComNo] bigint NULL DEFAULT 0
@@ -5915,6 +5765,7 @@ IF OBJECT_ID(N'dbo.TblSilaBranchLocalCopy', N'U') IS NULL CREATE TABLE [dbo].[Tb
     [MachineName] nvarchar(250) NULL,
     [ProgramVersion] nvarchar(250) NULL,
     [ReconcileDiff] int NULL DEFAULT 0,
+    [ReconcileText] nvarchar(max) NULL,
     [ReconcileUtc] datetime2(0) NULL,
     [RegisteredUtc] datetime2(0) NULL,
     [ServerName] nvarchar(250) NULL)
@@ -5926,6 +5777,7 @@ IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'MachineKey') IS NULL ALTER TABLE 
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'MachineName') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [MachineName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'ProgramVersion') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [ProgramVersion] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'ReconcileDiff') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [ReconcileDiff] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'ReconcileText') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [ReconcileText] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'ReconcileUtc') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [ReconcileUtc] datetime2(0) NULL
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'RegisteredUtc') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [RegisteredUtc] datetime2(0) NULL
 IF COL_LENGTH(N'dbo.TblSilaBranchLocalCopy', N'ServerName') IS NULL ALTER TABLE [dbo].[TblSilaBranchLocalCopy] ADD [ServerName] nvarchar(250) NULL
@@ -5959,11 +5811,15 @@ IF OBJECT_ID(N'dbo.TblStore', N'U') IS NULL CREATE TABLE [dbo].[TblStore] (
     [StoreID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [BranchID] bigint NULL DEFAULT 0,
     [FixedAssetID] bigint NULL DEFAULT 0,
+    [ItemID] bigint NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
     [NetPeriodBaseQuantity] decimal(18,3) NULL DEFAULT 0,
     [StoreName] nvarchar(250) NULL,
     [StoreTreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblStore', N'BranchID') IS NULL ALTER TABLE [dbo].[TblStore] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStore', N'FixedAssetID') IS NULL ALTER TABLE [dbo].[TblStore] ADD [FixedAssetID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblStore', N'ItemID') IS NULL ALTER TABLE [dbo].[TblStore] ADD [ItemID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblStore', N'Name') IS NULL ALTER TABLE [dbo].[TblStore] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblStore', N'NetPeriodBaseQuantity') IS NULL ALTER TABLE [dbo].[TblStore] ADD [NetPeriodBaseQuantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStore', N'StoreName') IS NULL ALTER TABLE [dbo].[TblStore] ADD [StoreName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblStore', N'StoreTreeID') IS NULL ALTER TABLE [dbo].[TblStore] ADD [StoreTreeID] bigint NULL DEFAULT 0
@@ -5971,10 +5827,14 @@ IF COL_LENGTH(N'dbo.TblStore', N'StoreTreeID') IS NULL ALTER TABLE [dbo].[TblSto
 --[TblStoreItem]
 IF OBJECT_ID(N'dbo.TblStoreItem', N'U') IS NULL CREATE TABLE [dbo].[TblStoreItem] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ItemCost] decimal(21,6) NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
+    [Qty] decimal(18,3) NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0,
     [StoreMelsavel] decimal(18,3) NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblStoreItem', N'ItemCost') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [ItemCost] decimal(21,6) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreItem', N'ItemID') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [ItemID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblStoreItem', N'Qty') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [Qty] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreItem', N'StoreID') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [StoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreItem', N'StoreMelsavel') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [StoreMelsavel] decimal(18,3) NULL DEFAULT 0
 
@@ -5984,7 +5844,7 @@ IF OBJECT_ID(N'dbo.TblStoreOrderNotice', N'U') IS NULL CREATE TABLE [dbo].[TblSt
     [ConnectorID] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [OrderID] bigint NULL DEFAULT 0,
-    [ReceivedAtUtc] datetime NULL,
+    [ReceivedAtUtc] datetime2(7) NULL,
     [RequestID] uniqueidentifier NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -5992,7 +5852,7 @@ IF OBJECT_ID(N'dbo.TblStoreOrderNotice', N'U') IS NULL CREATE TABLE [dbo].[TblSt
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'ConnectorID') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [ConnectorID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'Del') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'OrderID') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [OrderID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'ReceivedAtUtc') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [ReceivedAtUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'ReceivedAtUtc') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [ReceivedAtUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'RequestID') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [RequestID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [SaveTime] time(7) NULL
@@ -6002,9 +5862,9 @@ IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'SaveUser') IS NULL ALTER TABLE [dbo]
 IF OBJECT_ID(N'dbo.TblStoreOrderNoticeEpoch', N'U') IS NULL CREATE TABLE [dbo].[TblStoreOrderNoticeEpoch] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
-    [StartedAtUtc] datetime NULL)
+    [StartedAtUtc] datetime2(7) NULL)
 IF COL_LENGTH(N'dbo.TblStoreOrderNoticeEpoch', N'Del') IS NULL ALTER TABLE [dbo].[TblStoreOrderNoticeEpoch] ADD [Del] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblStoreOrderNoticeEpoch', N'StartedAtUtc') IS NULL ALTER TABLE [dbo].[TblStoreOrderNoticeEpoch] ADD [StartedAtUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblStoreOrderNoticeEpoch', N'StartedAtUtc') IS NULL ALTER TABLE [dbo].[TblStoreOrderNoticeEpoch] ADD [StartedAtUtc] datetime2(7) NULL
 
 --[TblSubLedgerControl]
 IF OBJECT_ID(N'dbo.TblSubLedgerControl', N'U') IS NULL CREATE TABLE [dbo].[TblSubLedgerControl] (
@@ -6016,7 +5876,7 @@ IF OBJECT_ID(N'dbo.TblSubLedgerControl', N'U') IS NULL CREATE TABLE [dbo].[TblSu
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
-    [PartyType] bigint NULL DEFAULT 0,
+    [PartyType] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -6030,7 +5890,7 @@ IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'EditDate') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'EditTime') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'EditUser') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'Note') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [Note] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'PartyType') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [PartyType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'PartyType') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [PartyType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblSubLedgerControl', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblSubLedgerControl] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -6158,7 +6018,7 @@ IF COL_LENGTH(N'dbo.TblTarkebaExpense', N'TreeID') IS NULL ALTER TABLE [dbo].[Tb
 --[TblTelegramBotUsageLimit]
 IF OBJECT_ID(N'dbo.TblTelegramBotUsageLimit', N'U') IS NULL CREATE TABLE [dbo].[TblTelegramBotUsageLimit] (
     [ActualCostUsd] decimal(18,3) NULL DEFAULT 0,
-    [AiRequestCount] bigint NULL DEFAULT 0,
+    [AiRequestCount] int NULL DEFAULT 0,
     [CachedTokens] nvarchar(250) NULL,
     [ChatID] bigint NULL DEFAULT 0,
     [EstimatedCostUsd] decimal(18,3) NULL DEFAULT 0,
@@ -6172,7 +6032,7 @@ IF OBJECT_ID(N'dbo.TblTelegramBotUsageLimit', N'U') IS NULL CREATE TABLE [dbo].[
     [UsageDate] date NULL,
     [UserNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'ActualCostUsd') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [ActualCostUsd] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'AiRequestCount') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [AiRequestCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'AiRequestCount') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [AiRequestCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'CachedTokens') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [CachedTokens] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'ChatID') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [ChatID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'EstimatedCostUsd') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [EstimatedCostUsd] decimal(18,3) NULL DEFAULT 0
@@ -6192,7 +6052,10 @@ IF OBJECT_ID(N'dbo.TblTelegramBotUser', N'U') IS NULL CREATE TABLE [dbo].[TblTel
     [ChatId] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DisplayName] nvarchar(250) NULL,
-    [FirstSeenAt] datetime NULL,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
+    [FirstSeenAt] datetime2(7) NULL,
     [LastLoginAt] datetime NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -6204,7 +6067,10 @@ IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'ApprovedByUser') IS NULL ALTER TABLE 
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'ChatId') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [ChatId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'Del') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'DisplayName') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [DisplayName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'FirstSeenAt') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [FirstSeenAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'EditDate') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [EditDate] date NULL
+IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'EditTime') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [EditTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'EditUser') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'FirstSeenAt') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [FirstSeenAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'LastLoginAt') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [LastLoginAt] datetime NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [SaveTime] time(7) NULL
@@ -6229,11 +6095,11 @@ IF OBJECT_ID(N'dbo.TblTelegramConversation', N'U') IS NULL CREATE TABLE [dbo].[T
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
-    [StartedAt] datetime NULL,
+    [StartedAt] datetime2(7) NULL,
     [Status] nvarchar(250) NULL,
     [SummaryUpToMessageID] bigint NULL DEFAULT 0,
     [TelegramUserId] bigint NULL DEFAULT 0,
-    [TurnCount] bigint NULL DEFAULT 0,
+    [TurnCount] int NULL DEFAULT 0,
     [UserNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'ChatId') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [ChatId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'Del') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [Del] int NULL DEFAULT 0
@@ -6248,11 +6114,11 @@ IF COL_LENGTH(N'dbo.TblTelegramConversation', N'RollingSummary') IS NULL ALTER T
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [SaveUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTelegramConversation', N'StartedAt') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [StartedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblTelegramConversation', N'StartedAt') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [StartedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'Status') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [Status] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'SummaryUpToMessageID') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [SummaryUpToMessageID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'TelegramUserId') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [TelegramUserId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTelegramConversation', N'TurnCount') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [TurnCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTelegramConversation', N'TurnCount') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [TurnCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'UserNo') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [UserNo] bigint NULL DEFAULT 0
 
 --[TblTelegramMessage]
@@ -6328,7 +6194,8 @@ IF COL_LENGTH(N'dbo.TblTelegramUserPreference', N'UserNo') IS NULL ALTER TABLE [
 IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [TreeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AccountClass] nvarchar(250) NULL,
-    [AccountClassManual] nvarchar(250) NULL,
+    [AccountClassManual] bit NULL DEFAULT 0,
+    [Amount] decimal(18,3) NULL DEFAULT 0,
     [CarColor] nvarchar(250) NULL,
     [CarCountry] nvarchar(250) NULL,
     [CardParentOverrideID] bigint NULL DEFAULT 0,
@@ -6338,11 +6205,12 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [CarMoreInfo] nvarchar(250) NULL,
     [CarName] nvarchar(250) NULL,
     [CarYearMade] nvarchar(250) NULL,
-    [CheckInDate] bit NULL DEFAULT 0,
-    [CheckOutDate] bit NULL DEFAULT 0,
+    [CheckInDate] datetime NULL,
+    [CheckOutDate] datetime NULL,
     [ChShowInAllTreeCost] bit NULL DEFAULT 0,
     [ContCode] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
+    [DisplayName] nvarchar(250) NULL,
     [DocumentClassification] tinyint NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time NULL,
@@ -6371,7 +6239,9 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [MelsavelFirstDa] decimal(18,3) NULL DEFAULT 0,
     [MelsavelFirstMa] decimal(18,3) NULL DEFAULT 0,
     [MobileNo] nvarchar(250) NULL,
+    [Name] nvarchar(250) NULL,
     [ParentID] bigint NULL DEFAULT 0,
+    [PayrollGroup] nvarchar(100) NULL,
     [RealCheckOutDate] datetime NULL,
     [RoomStatus] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
@@ -6385,8 +6255,8 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [TreeDetails] nvarchar(max) NULL,
     [TreeGroup] nvarchar(250) NULL,
     [TreeID_1] bigint NULL DEFAULT 0,
-    [TreeIdNumber] bigint NULL DEFAULT 0,
-    [TreeIdType] bigint NULL DEFAULT 0,
+    [TreeIdNumber] nvarchar(250) NULL,
+    [TreeIdType] nvarchar(250) NULL,
     [TreeLevel] bigint NULL DEFAULT 0,
     [TreeLocation] nvarchar(250) NULL,
     [TreeMelsavel] decimal(18,3) NULL DEFAULT 0,
@@ -6399,7 +6269,8 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [TreeType] nvarchar(250) NULL,
     [WelvezoDriverTreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblTree', N'AccountClass') IS NULL ALTER TABLE [dbo].[TblTree] ADD [AccountClass] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTree', N'AccountClassManual') IS NULL ALTER TABLE [dbo].[TblTree] ADD [AccountClassManual] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTree', N'AccountClassManual') IS NULL ALTER TABLE [dbo].[TblTree] ADD [AccountClassManual] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTree', N'Amount') IS NULL ALTER TABLE [dbo].[TblTree] ADD [Amount] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'CarColor') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarColor] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'CarCountry') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarCountry] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'CardParentOverrideID') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CardParentOverrideID] bigint NULL DEFAULT 0
@@ -6409,11 +6280,12 @@ IF COL_LENGTH(N'dbo.TblTree', N'CarMeter') IS NULL ALTER TABLE [dbo].[TblTree] A
 IF COL_LENGTH(N'dbo.TblTree', N'CarMoreInfo') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarMoreInfo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'CarName') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'CarYearMade') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarYearMade] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTree', N'CheckInDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CheckInDate] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTree', N'CheckOutDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CheckOutDate] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTree', N'CheckInDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CheckInDate] datetime NULL
+IF COL_LENGTH(N'dbo.TblTree', N'CheckOutDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CheckOutDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblTree', N'ChShowInAllTreeCost') IS NULL ALTER TABLE [dbo].[TblTree] ADD [ChShowInAllTreeCost] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'ContCode') IS NULL ALTER TABLE [dbo].[TblTree] ADD [ContCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'Del') IS NULL ALTER TABLE [dbo].[TblTree] ADD [Del] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTree', N'DisplayName') IS NULL ALTER TABLE [dbo].[TblTree] ADD [DisplayName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblTree] ADD [DocumentClassification] tinyint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'EditDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblTree', N'EditTime') IS NULL ALTER TABLE [dbo].[TblTree] ADD [EditTime] time NULL
@@ -6442,7 +6314,9 @@ IF COL_LENGTH(N'dbo.TblTree', N'MarbleWasteExpenseTreeID') IS NULL ALTER TABLE [
 IF COL_LENGTH(N'dbo.TblTree', N'MelsavelFirstDa') IS NULL ALTER TABLE [dbo].[TblTree] ADD [MelsavelFirstDa] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'MelsavelFirstMa') IS NULL ALTER TABLE [dbo].[TblTree] ADD [MelsavelFirstMa] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'MobileNo') IS NULL ALTER TABLE [dbo].[TblTree] ADD [MobileNo] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTree', N'Name') IS NULL ALTER TABLE [dbo].[TblTree] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'ParentID') IS NULL ALTER TABLE [dbo].[TblTree] ADD [ParentID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTree', N'PayrollGroup') IS NULL ALTER TABLE [dbo].[TblTree] ADD [PayrollGroup] nvarchar(100) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'RealCheckOutDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [RealCheckOutDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblTree', N'RoomStatus') IS NULL ALTER TABLE [dbo].[TblTree] ADD [RoomStatus] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [SaveDate] date NULL
@@ -6456,8 +6330,8 @@ IF COL_LENGTH(N'dbo.TblTree', N'TreeCurrID') IS NULL ALTER TABLE [dbo].[TblTree]
 IF COL_LENGTH(N'dbo.TblTree', N'TreeDetails') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeDetails] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeGroup') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeGroup] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeID_1') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeID_1] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTree', N'TreeIdNumber') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeIdNumber] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTree', N'TreeIdType') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeIdType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTree', N'TreeIdNumber') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeIdNumber] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTree', N'TreeIdType') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeIdType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeLevel') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeLevel] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'TreeLocation') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeLocation] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeMelsavel') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeMelsavel] decimal(18,3) NULL DEFAULT 0
@@ -6476,6 +6350,7 @@ IF OBJECT_ID(N'dbo.TblTreeCost', N'U') IS NULL CREATE TABLE [dbo].[TblTreeCost] 
     [Del] int NULL DEFAULT 0,
     [HideTreeCost] bit NULL DEFAULT 0,
     [MobileNo] nvarchar(250) NULL,
+    [Name] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -6484,15 +6359,17 @@ IF OBJECT_ID(N'dbo.TblTreeCost', N'U') IS NULL CREATE TABLE [dbo].[TblTreeCost] 
     [TreeGroup] nvarchar(250) NULL,
     [TreeID] bigint NULL DEFAULT 0,
     [TreeLevel] bigint NULL DEFAULT 0,
+    [TreeMelsavel] decimal(18,3) NULL DEFAULT 0,
     [TreeName] nvarchar(250) NULL,
     [TreeNote] nvarchar(max) NULL,
     [TreeNum] nvarchar(250) NULL,
     [TreeNumDoted] nvarchar(250) NULL,
     [TreeParentID] bigint NULL DEFAULT 0,
-    [TreeType] bigint NULL DEFAULT 0)
+    [TreeType] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblTreeCost', N'Del') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeCost', N'HideTreeCost') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [HideTreeCost] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeCost', N'MobileNo') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [MobileNo] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTreeCost', N'Name') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -6501,12 +6378,13 @@ IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeCostNo') IS NULL ALTER TABLE [dbo].[TblT
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeGroup') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeGroup] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeID') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeLevel') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeLevel] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeMelsavel') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeMelsavel] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeName') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeNote') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeNum') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeNum] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeNumDoted') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeNumDoted] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeParentID') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeParentID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeType') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTreeCost', N'TreeType') IS NULL ALTER TABLE [dbo].[TblTreeCost] ADD [TreeType] nvarchar(250) NULL
 
 --[TblTreeMelsavel]
 IF OBJECT_ID(N'dbo.TblTreeMelsavel', N'U') IS NULL CREATE TABLE [dbo].[TblTreeMelsavel] (
@@ -6616,16 +6494,30 @@ IF COL_LENGTH(N'dbo.TblTreeStatic', N'TreeID_TotalShra') IS NULL ALTER TABLE [db
 --[TblUnity]
 IF OBJECT_ID(N'dbo.TblUnity', N'U') IS NULL CREATE TABLE [dbo].[TblUnity] (
     [UnitID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Aladad] decimal(18,3) NULL DEFAULT 0,
     [DocumentDateTaslem] datetime NULL,
+    [DocumentNo] nvarchar(200) NULL,
     [EstehqaqDate] datetime NULL,
+    [IsDefault] bit NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
+    [ItemMelsavel] decimal(18,3) NULL DEFAULT 0,
+    [Position] nvarchar(250) NULL,
+    [Price] decimal(18,3) NULL DEFAULT 0,
+    [QaidID] bigint NULL DEFAULT 0,
     [UnitDefult] decimal(18,3) NULL DEFAULT 0,
     [UnitKmia] decimal(18,3) NULL DEFAULT 0,
     [UnitName] nvarchar(max) NULL,
     [UnitSar] decimal(18,3) NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblUnity', N'Aladad') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [Aladad] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'DocumentDateTaslem') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [DocumentDateTaslem] datetime NULL
+IF COL_LENGTH(N'dbo.TblUnity', N'DocumentNo') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [DocumentNo] nvarchar(200) NULL
 IF COL_LENGTH(N'dbo.TblUnity', N'EstehqaqDate') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [EstehqaqDate] datetime NULL
+IF COL_LENGTH(N'dbo.TblUnity', N'IsDefault') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [IsDefault] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'ItemID') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [ItemID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblUnity', N'ItemMelsavel') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [ItemMelsavel] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblUnity', N'Position') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [Position] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblUnity', N'Price') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [Price] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblUnity', N'QaidID') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [QaidID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'UnitDefult') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitDefult] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'UnitKmia') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitKmia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUnity', N'UnitName') IS NULL ALTER TABLE [dbo].[TblUnity] ADD [UnitName] nvarchar(max) NULL
@@ -6645,9 +6537,6 @@ IF OBJECT_ID(N'dbo.TblUser', N'U') IS NULL CREATE TABLE [dbo].[TblUser] (
     [IsShiftEmployee] int NULL DEFAULT 0,
     [KhazenaID] bigint NULL DEFAULT 0,
     [PaletteName] nvarchar(250) NULL,
-    [PrincipalID] bigint NULL DEFAULT 0,
-    [PrincipalType] bigint NULL DEFAULT 0,
-    [ResourceKey] nvarchar(250) NULL,
     [SkinName] nvarchar(250) NULL,
     [StoreID] bigint NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
@@ -6665,9 +6554,6 @@ IF COL_LENGTH(N'dbo.TblUser', N'IsDoctor') IS NULL ALTER TABLE [dbo].[TblUser] A
 IF COL_LENGTH(N'dbo.TblUser', N'IsShiftEmployee') IS NULL ALTER TABLE [dbo].[TblUser] ADD [IsShiftEmployee] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'KhazenaID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [KhazenaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'PaletteName') IS NULL ALTER TABLE [dbo].[TblUser] ADD [PaletteName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblUser', N'PrincipalID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [PrincipalID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblUser', N'PrincipalType') IS NULL ALTER TABLE [dbo].[TblUser] ADD [PrincipalType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblUser', N'ResourceKey') IS NULL ALTER TABLE [dbo].[TblUser] ADD [ResourceKey] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblUser', N'SkinName') IS NULL ALTER TABLE [dbo].[TblUser] ADD [SkinName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblUser', N'StoreID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [StoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'TreeCostID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [TreeCostID] bigint NULL DEFAULT 0
@@ -6801,6 +6687,7 @@ IF OBJECT_ID(N'dbo.TblVelratoBranchOutbox', N'U') IS NULL CREATE TABLE [dbo].[Tb
     [Reason] varchar(40) NULL,
     [Ref] varchar(24) NULL,
     [SendState] nvarchar(250) NULL,
+    [Seq] bigint NULL DEFAULT 0,
     [State] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'BuiltChangeNo') IS NULL ALTER TABLE [dbo].[TblVelratoBranchOutbox] ADD [BuiltChangeNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'ChangeNo') IS NULL ALTER TABLE [dbo].[TblVelratoBranchOutbox] ADD [ChangeNo] bigint NULL DEFAULT 0
@@ -6814,6 +6701,7 @@ IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'ReadyUtc') IS NULL ALTER TABLE [d
 IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'Reason') IS NULL ALTER TABLE [dbo].[TblVelratoBranchOutbox] ADD [Reason] varchar(40) NULL
 IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'Ref') IS NULL ALTER TABLE [dbo].[TblVelratoBranchOutbox] ADD [Ref] varchar(24) NULL
 IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'SendState') IS NULL ALTER TABLE [dbo].[TblVelratoBranchOutbox] ADD [SendState] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'Seq') IS NULL ALTER TABLE [dbo].[TblVelratoBranchOutbox] ADD [Seq] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoBranchOutbox', N'State') IS NULL ALTER TABLE [dbo].[TblVelratoBranchOutbox] ADD [State] nvarchar(250) NULL
 
 --[TblVelratoBranchSeedState]
@@ -6841,11 +6729,13 @@ IF OBJECT_ID(N'dbo.TblVelratoBranchSeedTouch', N'U') IS NULL CREATE TABLE [dbo].
     [Action] char(1) NULL,
     [BeforePrint] char(64) NULL,
     [Family] nvarchar(250) NULL,
-    [HeaderKey] bigint NULL DEFAULT 0)
+    [HeaderKey] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblVelratoBranchSeedTouch', N'Action') IS NULL ALTER TABLE [dbo].[TblVelratoBranchSeedTouch] ADD [Action] char(1) NULL
 IF COL_LENGTH(N'dbo.TblVelratoBranchSeedTouch', N'BeforePrint') IS NULL ALTER TABLE [dbo].[TblVelratoBranchSeedTouch] ADD [BeforePrint] char(64) NULL
 IF COL_LENGTH(N'dbo.TblVelratoBranchSeedTouch', N'Family') IS NULL ALTER TABLE [dbo].[TblVelratoBranchSeedTouch] ADD [Family] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoBranchSeedTouch', N'HeaderKey') IS NULL ALTER TABLE [dbo].[TblVelratoBranchSeedTouch] ADD [HeaderKey] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblVelratoBranchSeedTouch', N'UserNo') IS NULL ALTER TABLE [dbo].[TblVelratoBranchSeedTouch] ADD [UserNo] bigint NULL DEFAULT 0
 
 --[TblVelratoBranchServer]
 IF OBJECT_ID(N'dbo.TblVelratoBranchServer', N'U') IS NULL CREATE TABLE [dbo].[TblVelratoBranchServer] (
@@ -6903,7 +6793,7 @@ IF OBJECT_ID(N'dbo.TblVelratoServiceJob', N'U') IS NULL CREATE TABLE [dbo].[TblV
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [FinishedUtc] datetime NULL,
-    [Kind] bigint NULL DEFAULT 0,
+    [Kind] nvarchar(250) NULL,
     [LeaseOwner] nvarchar(250) NULL,
     [LeaseToken] nvarchar(250) NULL,
     [LeaseUntilUtc] datetime NULL,
@@ -6930,7 +6820,7 @@ IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'EditDate') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'EditTime') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'EditUser') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'FinishedUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [FinishedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'Kind') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [Kind] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'Kind') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [Kind] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'LeaseOwner') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [LeaseOwner] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'LeaseToken') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [LeaseToken] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'LeaseUntilUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJob] ADD [LeaseUntilUtc] datetime NULL
@@ -6953,32 +6843,32 @@ IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'State') IS NULL ALTER TABLE [dbo].[
 
 --[TblVelratoServiceJobKind]
 IF OBJECT_ID(N'dbo.TblVelratoServiceJobKind', N'U') IS NULL CREATE TABLE [dbo].[TblVelratoServiceJobKind] (
-    [AllowedHourFrom] bit NULL DEFAULT 0,
-    [AllowedHourTo] bit NULL DEFAULT 0,
+    [AllowedHourFrom] int NULL DEFAULT 0,
+    [AllowedHourTo] int NULL DEFAULT 0,
     [Caption] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [Enabled] nvarchar(250) NULL,
-    [IntervalMinutes] bigint NULL DEFAULT 0,
-    [Kind] bigint NULL DEFAULT 0,
+    [IntervalMinutes] int NULL DEFAULT 0,
+    [Kind] nvarchar(250) NULL,
     [LastResult] nvarchar(250) NULL,
     [LastRunUtc] datetime NULL,
-    [NextRunUtc] datetime NULL)
-IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'AllowedHourFrom') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [AllowedHourFrom] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'AllowedHourTo') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [AllowedHourTo] bit NULL DEFAULT 0
+    [NextRunUtc] datetime2(7) NULL)
+IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'AllowedHourFrom') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [AllowedHourFrom] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'AllowedHourTo') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [AllowedHourTo] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Caption') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Caption] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Del') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'EditDate') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'EditTime') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'EditUser') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Enabled') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Enabled] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'IntervalMinutes') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [IntervalMinutes] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Kind') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Kind] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'IntervalMinutes') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [IntervalMinutes] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Kind') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Kind] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'LastResult') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [LastResult] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'LastRunUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [LastRunUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'NextRunUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [NextRunUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'NextRunUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [NextRunUtc] datetime2(7) NULL
 
 --[TblVelratoServiceJobWorker]
 IF OBJECT_ID(N'dbo.TblVelratoServiceJobWorker', N'U') IS NULL CREATE TABLE [dbo].[TblVelratoServiceJobWorker] (
@@ -7052,7 +6942,7 @@ IF OBJECT_ID(N'dbo.TblWelvezoNaqlList', N'U') IS NULL CREATE TABLE [dbo].[TblWel
     [WelvezoNaqlListAlwasf] nvarchar(max) NULL,
     [WelvezoNaqlListName] nvarchar(250) NULL,
     [WelvezoNaqlListNo] bigint NULL DEFAULT 0,
-    [WelvezoNaqlQema] nvarchar(250) NULL)
+    [WelvezoNaqlQema] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'Del') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [DeleteUser] bigint NULL DEFAULT 0
@@ -7064,7 +6954,7 @@ IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlCityID') IS NULL ALTER TAB
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlListAlwasf') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlListAlwasf] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlListName') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlListName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlListNo') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlListNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlQema') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlQema] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlQema') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlQema] decimal(18,3) NULL DEFAULT 0
 
 --[TblWelvezoNaqlListPrice]
 IF OBJECT_ID(N'dbo.TblWelvezoNaqlListPrice', N'U') IS NULL CREATE TABLE [dbo].[TblWelvezoNaqlListPrice] (
@@ -7072,283 +6962,11 @@ IF OBJECT_ID(N'dbo.TblWelvezoNaqlListPrice', N'U') IS NULL CREATE TABLE [dbo].[T
     [WelvezoHajezKmia] nvarchar(250) NULL,
     [WelvezoNaqlCityID] bigint NULL DEFAULT 0,
     [WelvezoNaqlListID] bigint NULL DEFAULT 0,
-    [WelvezoNaqlQema] nvarchar(250) NULL)
+    [WelvezoNaqlQema] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlListPrice', N'WelvezoHajezKmia') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlListPrice] ADD [WelvezoHajezKmia] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlListPrice', N'WelvezoNaqlCityID') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlListPrice] ADD [WelvezoNaqlCityID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlListPrice', N'WelvezoNaqlListID') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlListPrice] ADD [WelvezoNaqlListID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWelvezoNaqlListPrice', N'WelvezoNaqlQema') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlListPrice] ADD [WelvezoNaqlQema] nvarchar(250) NULL
-
---[TblWhatsAppAutomationRule]
-IF OBJECT_ID(N'dbo.TblWhatsAppAutomationRule', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppAutomationRule] (
-    [CreatedByUser] nvarchar(250) NULL,
-    [IsEnabled] bit NULL DEFAULT 0,
-    [RuleCode] nvarchar(250) NULL,
-    [TemplateCode] nvarchar(250) NULL,
-    [TriggerCode] nvarchar(250) NULL,
-    [UpdatedAtUtc] datetime NULL,
-    [UpdatedByUser] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'CreatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [CreatedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'IsEnabled') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [IsEnabled] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'RuleCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [RuleCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'TemplateCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [TemplateCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'TriggerCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [TriggerCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'UpdatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [UpdatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'UpdatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [UpdatedByUser] nvarchar(250) NULL
-
---[TblWhatsAppBatch]
-IF OBJECT_ID(N'dbo.TblWhatsAppBatch', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppBatch] (
-    [BatchId] bigint NULL DEFAULT 0,
-    [CancellationRequested] bigint NULL DEFAULT 0,
-    [CompletedUtc] datetime NULL,
-    [CreatedBy] nvarchar(100) NULL,
-    [CreatedDeviceFingerprint] nvarchar(250) NULL,
-    [CreatedUtc] datetime2 NULL,
-    [DelayMaxSeconds] bigint NULL DEFAULT 0,
-    [DelayMinSeconds] bigint NULL DEFAULT 0,
-    [PauseEveryCount] bigint NULL DEFAULT 0,
-    [PauseMaxSeconds] bigint NULL DEFAULT 0,
-    [PauseMinSeconds] bigint NULL DEFAULT 0,
-    [PauseRequested] bigint NULL DEFAULT 0,
-    [RetryDefiniteFailures] nvarchar(250) NULL,
-    [RowVersion] rowversion NOT NULL,
-    [StartedUtc] datetime NULL,
-    [Status] nvarchar(250) NULL,
-    [ValidateNumbers] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'BatchId') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [BatchId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CancellationRequested') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CancellationRequested] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CompletedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CompletedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CreatedBy') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CreatedBy] nvarchar(100) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CreatedDeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CreatedDeviceFingerprint] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'DelayMaxSeconds') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [DelayMaxSeconds] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'DelayMinSeconds') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [DelayMinSeconds] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseEveryCount') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [PauseEveryCount] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseMaxSeconds') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [PauseMaxSeconds] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseMinSeconds') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [PauseMinSeconds] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseRequested') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [PauseRequested] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'RetryDefiniteFailures') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [RetryDefiniteFailures] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [RowVersion] rowversion NOT NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'StartedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [StartedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'Status') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [Status] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'ValidateNumbers') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [ValidateNumbers] nvarchar(250) NULL
-
---[TblWhatsAppConsent]
-IF OBJECT_ID(N'dbo.TblWhatsAppConsent', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppConsent] (
-    [ConsentId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AccountId] bigint NULL DEFAULT 0,
-    [ConsentStatus] nvarchar(250) NULL,
-    [CreatedAtUtc] datetime NULL,
-    [CreatedByUser] nvarchar(250) NULL,
-    [Evidence] nvarchar(250) NULL,
-    [EvidenceAtUtc] datetime NULL,
-    [RecipientE164] nvarchar(250) NULL,
-    [RowVersion] rowversion NOT NULL,
-    [Source] nvarchar(250) NULL,
-    [UpdatedAtUtc] datetime NULL,
-    [UpdatedByUser] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'AccountId') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [AccountId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'ConsentStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [ConsentStatus] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'CreatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [CreatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'CreatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [CreatedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'Evidence') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [Evidence] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'EvidenceAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [EvidenceAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'RecipientE164') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [RecipientE164] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [RowVersion] rowversion NOT NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'Source') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [Source] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'UpdatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [UpdatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'UpdatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [UpdatedByUser] nvarchar(250) NULL
-
---[TblWhatsAppDeviceConfig]
-IF OBJECT_ID(N'dbo.TblWhatsAppDeviceConfig', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppDeviceConfig] (
-    [DeviceConfigId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ConnectedNumber] bigint NULL DEFAULT 0,
-    [CreatedAtUtc] datetime NULL,
-    [CreatedByUser] nvarchar(250) NULL,
-    [DeviceFingerprint] nvarchar(250) NULL,
-    [DeviceMode] bigint NULL DEFAULT 0,
-    [DispatcherFingerprint] nvarchar(250) NULL,
-    [IsEnabled] bit NULL DEFAULT 0,
-    [OriginalFingerprint] nvarchar(250) NULL,
-    [PendingLocalCleanupSessionId] bigint NULL DEFAULT 0,
-    [PendingRemoteCleanupSessionId] bigint NULL DEFAULT 0,
-    [RowVersion] rowversion NOT NULL,
-    [SessionId] bigint NULL DEFAULT 0,
-    [SessionStatus] nvarchar(250) NULL,
-    [UpdatedAtUtc] datetime NULL,
-    [UpdatedByUser] nvarchar(250) NULL,
-    [WorkerLeaseActive] nvarchar(250) NULL,
-    [WorkerLeaseExpiresAtUtc] datetime NULL,
-    [WorkerLeaseOwner] nvarchar(250) NULL,
-    [WorkerLeaseToken] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'ConnectedNumber') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [ConnectedNumber] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'CreatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [CreatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'CreatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [CreatedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'DeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [DeviceFingerprint] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'DeviceMode') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [DeviceMode] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'DispatcherFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [DispatcherFingerprint] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'IsEnabled') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [IsEnabled] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'OriginalFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [OriginalFingerprint] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'PendingLocalCleanupSessionId') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [PendingLocalCleanupSessionId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'PendingRemoteCleanupSessionId') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [PendingRemoteCleanupSessionId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [RowVersion] rowversion NOT NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'SessionId') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [SessionId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'SessionStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [SessionStatus] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'UpdatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [UpdatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'UpdatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [UpdatedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'WorkerLeaseActive') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [WorkerLeaseActive] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'WorkerLeaseExpiresAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [WorkerLeaseExpiresAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'WorkerLeaseOwner') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [WorkerLeaseOwner] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'WorkerLeaseToken') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [WorkerLeaseToken] nvarchar(250) NULL
-
---[TblWhatsAppMediaBlob]
-IF OBJECT_ID(N'dbo.TblWhatsAppMediaBlob', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppMediaBlob] (
-    [MediaBlobId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [BatchId] bigint NULL DEFAULT 0,
-    [CompletedUtc] datetime NULL,
-    [MimeType] bigint NULL DEFAULT 0,
-    [RetainUntilUtc] datetime NULL,
-    [SafeFileName] nvarchar(250) NULL,
-    [Sha256] nvarchar(250) NULL,
-    [SizeBytes] bigint NULL DEFAULT 0,
-    [Status] nvarchar(250) NULL,
-    [TemporaryBytes] varbinary(max) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'BatchId') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [BatchId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'CompletedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [CompletedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'MimeType') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [MimeType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'RetainUntilUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [RetainUntilUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'SafeFileName') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [SafeFileName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'Sha256') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [Sha256] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'SizeBytes') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [SizeBytes] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'Status') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [Status] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'TemporaryBytes') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [TemporaryBytes] varbinary(max) NULL
-
---[TblWhatsAppOutbox]
-IF OBJECT_ID(N'dbo.TblWhatsAppOutbox', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppOutbox] (
-    [OutboxId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AssignedDispatcherFingerprint] nvarchar(250) NULL,
-    [AttemptCount] bigint NULL DEFAULT 0,
-    [BatchId] bigint NULL DEFAULT 0,
-    [CancellationRequested] nvarchar(250) NULL,
-    [CancellationRequestedAtUtc] datetime NULL,
-    [CancellationRequestedByUser] nvarchar(250) NULL,
-    [CompletedAtUtc] datetime NULL,
-    [CreatedAtUtc] datetime NULL,
-    [CreatedByUser] nvarchar(250) NULL,
-    [CreatedDeviceFingerprint] nvarchar(250) NULL,
-    [CreatedUtc] datetime2 NULL,
-    [DiagnosticCode] nvarchar(250) NULL,
-    [IsPaused] bit NULL DEFAULT 0,
-    [JobLeaseExpiresAtUtc] datetime NULL,
-    [JobLeaseOwner] nvarchar(250) NULL,
-    [JobLeaseToken] nvarchar(250) NULL,
-    [JobStatus] decimal(18,3) NULL DEFAULT 0,
-    [MessageKind] bigint NULL DEFAULT 0,
-    [MessageText] nvarchar(max) NULL,
-    [NextAttemptAtUtc] datetime NULL,
-    [ProviderMessageId] bigint NULL DEFAULT 0,
-    [ProviderStatus] nvarchar(250) NULL,
-    [RecipientE164] nvarchar(250) NULL,
-    [RequestId] uniqueidentifier NULL,
-    [SessionId] bigint NULL DEFAULT 0,
-    [SourceId] bigint NULL DEFAULT 0,
-    [SourceKind] nvarchar(50) NULL,
-    [UpdatedAtUtc] datetime NULL,
-    [UpdatedByUser] nvarchar(250) NULL,
-    [UserMessage] nvarchar(max) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'AssignedDispatcherFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [AssignedDispatcherFingerprint] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'AttemptCount') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [AttemptCount] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'BatchId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [BatchId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CancellationRequested') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CancellationRequested] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CancellationRequestedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CancellationRequestedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CancellationRequestedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CancellationRequestedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CompletedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CompletedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CreatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CreatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CreatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CreatedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CreatedDeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CreatedDeviceFingerprint] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'DiagnosticCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [DiagnosticCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'IsPaused') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [IsPaused] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'JobLeaseExpiresAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [JobLeaseExpiresAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'JobLeaseOwner') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [JobLeaseOwner] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'JobLeaseToken') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [JobLeaseToken] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'JobStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [JobStatus] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'MessageKind') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [MessageKind] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'MessageText') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [MessageText] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'NextAttemptAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [NextAttemptAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'ProviderMessageId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [ProviderMessageId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'ProviderStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [ProviderStatus] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'RecipientE164') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [RecipientE164] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'RequestId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [RequestId] uniqueidentifier NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'SessionId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [SessionId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'SourceId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [SourceId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'SourceKind') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [SourceKind] nvarchar(50) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'UpdatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [UpdatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'UpdatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [UpdatedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'UserMessage') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [UserMessage] nvarchar(max) NULL
-
---[TblWhatsAppOutboxAttachment]
-IF OBJECT_ID(N'dbo.TblWhatsAppOutboxAttachment', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppOutboxAttachment] (
-    [AttachmentId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AttachmentKind] bigint NULL DEFAULT 0,
-    [MediaBlobId] bigint NULL DEFAULT 0,
-    [MimeType] bigint NULL DEFAULT 0,
-    [OutboxId] bigint NULL DEFAULT 0,
-    [PurgedAtUtc] datetime NULL,
-    [RetainUntilUtc] datetime NULL,
-    [SafeFileName] nvarchar(250) NULL,
-    [Sha256] nvarchar(250) NULL,
-    [SizeBytes] bigint NULL DEFAULT 0,
-    [TemporaryBytes] varbinary(max) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'AttachmentKind') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [AttachmentKind] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'MediaBlobId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [MediaBlobId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'MimeType') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [MimeType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'OutboxId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [OutboxId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'PurgedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [PurgedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'RetainUntilUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [RetainUntilUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'SafeFileName') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [SafeFileName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'Sha256') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [Sha256] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'SizeBytes') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [SizeBytes] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'TemporaryBytes') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [TemporaryBytes] varbinary(max) NULL
-
---[TblWhatsAppOutboxEvent]
-IF OBJECT_ID(N'dbo.TblWhatsAppOutboxEvent', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppOutboxEvent] (
-    [EventId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AttemptNo] bigint NULL DEFAULT 0,
-    [CreatedUtc] datetime2 NULL,
-    [DeviceFingerprint] nvarchar(250) NULL,
-    [DiagnosticCode] nvarchar(250) NULL,
-    [NextStatus] nvarchar(250) NULL,
-    [OutboxId] bigint NULL DEFAULT 0,
-    [PreviousStatus] nvarchar(250) NULL,
-    [ProviderMessageId] bigint NULL DEFAULT 0,
-    [UserId] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'AttemptNo') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [AttemptNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'DeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [DeviceFingerprint] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'DiagnosticCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [DiagnosticCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'NextStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [NextStatus] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'OutboxId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [OutboxId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'PreviousStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [PreviousStatus] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'ProviderMessageId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [ProviderMessageId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'UserId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [UserId] bigint NULL DEFAULT 0
-
---[TblWhatsAppTemplate]
-IF OBJECT_ID(N'dbo.TblWhatsAppTemplate', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppTemplate] (
-    [TemplateId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [CreatedByUser] nvarchar(250) NULL,
-    [IsActive] bit NULL DEFAULT 0,
-    [TemplateBody] nvarchar(max) NULL,
-    [TemplateCode] nvarchar(250) NULL,
-    [TemplateName] nvarchar(250) NULL,
-    [UpdatedAtUtc] datetime NULL,
-    [UpdatedByUser] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppTemplate', N'CreatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppTemplate] ADD [CreatedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppTemplate', N'IsActive') IS NULL ALTER TABLE [dbo].[TblWhatsAppTemplate] ADD [IsActive] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppTemplate', N'TemplateBody') IS NULL ALTER TABLE [dbo].[TblWhatsAppTemplate] ADD [TemplateBody] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppTemplate', N'TemplateCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppTemplate] ADD [TemplateCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppTemplate', N'TemplateName') IS NULL ALTER TABLE [dbo].[TblWhatsAppTemplate] ADD [TemplateName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppTemplate', N'UpdatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppTemplate] ADD [UpdatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppTemplate', N'UpdatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppTemplate] ADD [UpdatedByUser] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlListPrice', N'WelvezoNaqlQema') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlListPrice] ADD [WelvezoNaqlQema] decimal(18,3) NULL DEFAULT 0
 
 --[TblWorkspaceGroupHomeSection]
 IF OBJECT_ID(N'dbo.TblWorkspaceGroupHomeSection', N'U') IS NULL CREATE TABLE [dbo].[TblWorkspaceGroupHomeSection] (
@@ -8090,7 +7708,7 @@ IF COL_LENGTH(N'dbo.TblSecurity', N'UserSarType') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblSecurity', N'UserSkipItemMelsavel') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [UserSkipItemMelsavel] bit NULL DEFAULT 0
 
 --[ViewTree]
-IF OBJECT_ID(N'dbo.ViewTree', N'V') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewTree] AS
+IF OBJECT_ID(N'dbo.ViewTree') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewTree] AS
 WITH Chain AS (
     SELECT t.TreeID AS LeafID, t.TreeID AS AncestorID, t.TreeParentID AS NextID, t.TreeLevel AS AncestorLevel, t.TreeName AS AncestorName, 0 AS Steps
     FROM dbo.TblTree t
@@ -8124,7 +7742,7 @@ FROM dbo.TblTree t JOIN Chain c ON c.LeafID = t.TreeID
 GROUP BY t.TreeID, t.TreeParentID, t.TreeNum, t.TreeNumDoted, t.TreeName, t.TreeType, t.TreeLevel, t.TreeGroup, t.HideTree, t.Del')
 
 --[ViewFatora]
-IF OBJECT_ID(N'dbo.ViewFatora', N'V') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewFatora] AS
+IF OBJECT_ID(N'dbo.ViewFatora') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewFatora] AS
 SELECT f.FatoraID, f.DocumentType, f.DocumentNo, f.DocumentDate, f.TreeID, t.TreeName, f.StoreID, f.CurrID, f.BranchID,
     f.TreeCostID, f.FatoraTotal, f.FatoraAlkhasm, f.FatoraAlsafy, f.FatoraAlmadfo, f.FatoraAlbaqy, f.Del, f.DocumentWait, f.SaveUser,
     h.IDNumber AS LineID, h.ItemID, ISNULL(h.ItemName, i.ItemName) AS ItemName, h.UnitID, h.Kmia AS Quantity, h.Sar AS Price,
@@ -8135,7 +7753,7 @@ LEFT JOIN dbo.TblItem i ON i.ItemID = h.ItemID
 LEFT JOIN dbo.TblTree t ON t.TreeID = f.TreeID')
 
 --[ViewAccountCardMembership]
-IF OBJECT_ID(N'dbo.ViewAccountCardMembership', N'V') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewAccountCardMembership] AS
+IF OBJECT_ID(N'dbo.ViewAccountCardMembership') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewAccountCardMembership] AS
 WITH Chain AS (
     SELECT t.TreeID AS LeafID, t.TreeID AS AncestorID, COALESCE(t.CardParentOverrideID, t.TreeParentID) AS NextID, t.TreeLevel AS AncestorLevel, 0 AS Steps
     FROM dbo.TblTree t
@@ -8150,7 +7768,7 @@ FROM Chain c
 WHERE c.AncestorLevel = 2')
 
 --[vw_AdmissionNo]
-IF OBJECT_ID(N'dbo.vw_AdmissionNo', N'V') IS NULL EXEC(N'CREATE VIEW [dbo].[vw_AdmissionNo] AS
+IF OBJECT_ID(N'dbo.vw_AdmissionNo') IS NULL EXEC(N'CREATE VIEW [dbo].[vw_AdmissionNo] AS
 SELECT e.EnterNo, e.SickNo, s.SickName, s.TreeID,
     ISNULL(CONVERT(nvarchar(20), t.TreeNum) + N''-'' + t.TreeName, N'''') AS TreeNameText,
     e.EnterDate, e.EiadaNo, e.DocNo
@@ -8160,7 +7778,7 @@ LEFT JOIN dbo.TblTree t ON t.TreeID = s.TreeID
 WHERE ISNULL(e.Del, 0) <> 1')
 
 --[sp_GetWaitUsingDrugsByAdmissionNo]
-IF OBJECT_ID(N'dbo.sp_GetWaitUsingDrugsByAdmissionNo', N'P') IS NULL EXEC(N'CREATE PROCEDURE [dbo].[sp_GetWaitUsingDrugsByAdmissionNo]
+IF OBJECT_ID(N'dbo.sp_GetWaitUsingDrugsByAdmissionNo') IS NULL EXEC(N'CREATE PROCEDURE [dbo].[sp_GetWaitUsingDrugsByAdmissionNo]
     @EnterNo bigint
 AS
 BEGIN
@@ -8187,3 +7805,11 @@ BEGIN
                             AND ISNULL(d.Del, 0) <> 1 AND ISNULL(f.Del, 0) <> 1)
     ORDER BY p.PrescriptionID DESC, v.IDNumber;
 END')
+
+--[UX_TblVelratoServiceJob_Active]
+IF NOT EXISTS (SELECT 1 FROM sys.indexes WHERE name = N'UX_TblVelratoServiceJob_Active' AND object_id = OBJECT_ID(N'dbo.TblVelratoServiceJob'))
+EXEC(N'IF NOT EXISTS (SELECT 1 FROM dbo.TblVelratoServiceJob WHERE State IN (''pending'', ''running'') AND Del = 0 GROUP BY Kind, ScopeKey HAVING COUNT(*) > 1) CREATE UNIQUE INDEX UX_TblVelratoServiceJob_Active ON dbo.TblVelratoServiceJob (Kind, ScopeKey) WHERE State IN (''pending'', ''running'') AND Del = 0')
+
+--[UX_TblKhedma_RoomChargeEnterNo]
+IF NOT EXISTS (SELECT 1 FROM sys.indexes WHERE name = N'UX_TblKhedma_RoomChargeEnterNo' AND object_id = OBJECT_ID(N'dbo.TblKhedma'))
+EXEC(N'IF NOT EXISTS (SELECT 1 FROM dbo.TblKhedma WHERE RoomChargeEnterNo IS NOT NULL GROUP BY RoomChargeEnterNo HAVING COUNT(*) > 1) CREATE UNIQUE INDEX UX_TblKhedma_RoomChargeEnterNo ON dbo.TblKhedma (RoomChargeEnterNo) WHERE RoomChargeEnterNo IS NOT NULL')
