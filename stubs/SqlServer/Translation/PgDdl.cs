@@ -21,8 +21,15 @@ namespace SqlServerStandIn.Translation
         {
             if (c.DataType == null)
             {
-                if (c.ComputedColumnExpression != null) throw Unsupported(c, "computed column");
-                throw Unsupported(c, "column without type");
+                // A computed column: a stored generated column of the type its CONVERT/CAST gives; its T-SQL text stays in the comment for sys.computed_columns.
+                var e = c.ComputedColumnExpression;
+                var typed = new FirstConversion();
+                e?.Accept(typed);
+                if (typed.Type == null) throw Unsupported(c, e != null ? "computed column" : "column without type");
+                var ct = TypeMap.From(typed.Type);
+                var text = string.Concat(Enumerable.Range(e.FirstTokenIndex, e.LastTokenIndex - e.FirstTokenIndex + 1).Select(i => e.ScriptTokenStream[i].Text));
+                after.Add("COMMENT ON COLUMN " + table + "." + Q(c.ColumnIdentifier.Value) + " IS " + Lit(c.ColumnIdentifier.Value + "\t" + ct.Declared + "\t(" + text + ")"));
+                return (forAdd ? "ADD COLUMN " : "") + Q(c.ColumnIdentifier.Value) + " " + ct.Pg + " GENERATED ALWAYS AS (" + Expr(e) + ") STORED";
             }
             var t = TypeMap.From(c.DataType);
             var sb = Q(c.ColumnIdentifier.Value) + " " + t.Pg;
@@ -59,6 +66,13 @@ namespace SqlServerStandIn.Translation
             if (c.Index != null) after.Add(IndexSql(c.Index.Name, table, c.Index.Unique, new[] { Q(c.ColumnIdentifier.Value) }, null));
             after.Add(ColumnComment(table, c, t));
             return (forAdd ? "ADD COLUMN " : "") + sb;
+        }
+
+        sealed class FirstConversion : TSqlFragmentVisitor
+        {
+            public DataTypeReference Type;
+            public override void Visit(CastCall node) => Type ??= node.DataType;
+            public override void Visit(ConvertCall node) => Type ??= node.DataType;
         }
 
         static string Actions(ForeignKeyConstraintDefinition fk)
@@ -125,7 +139,20 @@ namespace SqlServerStandIn.Translation
             var table = Obj(at.SchemaObjectName);
             var after = new List<string>();
             var items = new List<string>();
-            foreach (var c in at.Definition.ColumnDefinitions) items.Add(Column(c, table, after, true));
+            foreach (var c in at.Definition.ColumnDefinitions)
+            {
+                if (c.DataType == null && c.ComputedColumnExpression != null)
+                {
+                    // a computed column: its type is read from a probe view of its expression over the table
+                    var expr = Expr(c.ComputedColumnExpression);
+                    after.Add("DO $cc$ DECLARE t text; BEGIN DROP VIEW IF EXISTS pg_temp.\"__cc_probe\"; CREATE TEMP VIEW \"__cc_probe\" AS SELECT " + expr + " AS \"v\" FROM " + table + ";"
+                        + " SELECT format_type(atttypid, atttypmod) INTO t FROM pg_attribute WHERE attrelid = 'pg_temp.__cc_probe'::regclass AND attname = 'v'; DROP VIEW pg_temp.\"__cc_probe\";"
+                        + " EXECUTE format('ALTER TABLE " + table.Replace("'", "''") + " ADD COLUMN " + Q(c.ColumnIdentifier.Value).Replace("'", "''") + " %s GENERATED ALWAYS AS (%s) STORED', t, " + Lit(expr) + "); END $cc$");
+                    after.Add("COMMENT ON COLUMN " + table + "." + Q(c.ColumnIdentifier.Value) + " IS " + Lit(c.ColumnIdentifier.Value + "\t"));
+                    continue;
+                }
+                items.Add(Column(c, table, after, true));
+            }
             foreach (var k in at.Definition.TableConstraints)
             {
                 var s = Constraint(k, table, after);
@@ -149,7 +176,7 @@ namespace SqlServerStandIn.Translation
                 case AlterTableAlterColumnOption.Null:
                 case AlterTableAlterColumnOption.NotNull:
                     break;
-                default: return "SELECT 1 WHERE false";
+                default: return "";
             }
             if (ac.DataType == null) throw Unsupported(ac, "ALTER COLUMN");
             var t = TypeMap.From(ac.DataType);
@@ -245,7 +272,9 @@ namespace SqlServerStandIn.Translation
             var name = Obj(v.SchemaObjectName);
             var cols = v.Columns.Count > 0 ? " (" + string.Join(", ", v.Columns.Select(i => Q(i.Value))) + ")" : "";
             var body = Ctes(v.SelectStatement.WithCtesAndXmlNamespaces) + Query(v.SelectStatement.QueryExpression);
-            return (replace ? "DROP VIEW IF EXISTS " + name + "; " : "") + "CREATE VIEW " + name + cols + " AS " + body;
+            var text = string.Concat(Enumerable.Range(v.FirstTokenIndex, v.LastTokenIndex - v.FirstTokenIndex + 1).Select(i => v.ScriptTokenStream[i].Text));
+            return (replace ? "DROP VIEW IF EXISTS " + name + "; " : "") + "CREATE VIEW " + name + cols + " AS " + body
+                + "; INSERT INTO tsql.view_text VALUES (to_regclass(" + Lit(name) + ")::oid, " + Lit(text) + ") ON CONFLICT (oid) DO UPDATE SET definition = EXCLUDED.definition";
         }
     }
 }
