@@ -303,7 +303,7 @@ Partial Public Class FrmMain
     Private Const PayrollLicenseName As String = "المرتبات"
 
     Private _useSilaWorkspace As Boolean
-    Private _shellDisplayState As SilaMainShellDisplayState = SilaMainShellDisplayState.Uninitialized
+    Private _shellDisplayState As SilaMainShellDisplayState
     Private _mainShellTransitionCoordinator As VelratoWorkspaceNavigationTransitionCoordinator
 
     Private ClassicMainShellStateCaptured As Boolean

@@ -64,9 +64,10 @@ Public Enum SilaMainShellDisplayState
 	Classic = 1
 	Workspace = 2
 	None
-	Uninitialized
 	Loading
 	Hidden
+	' The state of a main window that no sign-in has prepared (the coordinator shows it so before the login): PreLogin.
+	Uninitialized = PreLogin
 End Enum
 
 ''' <summary>
