@@ -6,8 +6,12 @@ namespace SqlServerStandIn.Translation
     sealed partial class Gen
     {
         /// <summary>The comment that keeps a column's declared name and T-SQL type.</summary>
-        static string ColumnComment(string table, ColumnDefinition c, TypeMap t) =>
-            "COMMENT ON COLUMN " + table + "." + Q(c.ColumnIdentifier.Value) + " IS " + Lit(c.ColumnIdentifier.Value + "\t" + t.Declared);
+        static string ColumnComment(string table, ColumnDefinition c, TypeMap t)
+        {
+            // a named default constraint's name goes third ("Name<TAB>type<TAB>DF_name") for sys.default_constraints
+            var df = c.DefaultConstraint?.ConstraintIdentifier?.Value ?? c.Constraints.OfType<DefaultConstraintDefinition>().FirstOrDefault()?.ConstraintIdentifier?.Value;
+            return "COMMENT ON COLUMN " + table + "." + Q(c.ColumnIdentifier.Value) + " IS " + Lit(c.ColumnIdentifier.Value + "\t" + t.Declared + (df != null ? "\t" + df : ""));
+        }
 
         string Default(ScalarExpression e, TypeMap t)
         {
@@ -89,6 +93,8 @@ namespace SqlServerStandIn.Translation
                         + (fk.ReferencedTableColumns.Count > 0 ? " (" + string.Join(", ", fk.ReferencedTableColumns.Select(i => Q(i.Value))) + ")" : "") + Actions(fk);
                 case DefaultConstraintDefinition d when d.Column != null:
                     after.Add("ALTER TABLE " + table + " ALTER COLUMN " + Q(d.Column.Value) + " SET DEFAULT " + Default(d.Expression, null));
+                    if (d.ConstraintIdentifier != null)
+                        after.Add("SELECT tsql.name_default(" + Lit(table) + ", " + Lit(d.Column.Value) + ", " + Lit(d.ConstraintIdentifier.Value) + ")");
                     return null;
             }
             throw Unsupported(k);

@@ -177,8 +177,9 @@ CREATE OR REPLACE FUNCTION tsql.hashbytes(text, text) RETURNS bytea LANGUAGE sql
 
 CREATE OR REPLACE FUNCTION tsql.crypt_gen_random(integer) RETURNS bytea LANGUAGE sql VOLATILE AS
   $f$SELECT decode(string_agg(lpad(to_hex(floor(random() * 256)::int), 2, '0'), ''), 'hex') FROM generate_series(1, $1)$f$;
-CREATE SEQUENCE IF NOT EXISTS tsql.rowversion;
-CREATE OR REPLACE FUNCTION tsql.next_rowversion() RETURNS bytea LANGUAGE sql VOLATILE AS $f$SELECT int8send(nextval('tsql.rowversion'))$f$;
+-- (no sequence: SCOPE_IDENTITY() is PostgreSQL's lastval(), which a rowversion default must not move)
+CREATE OR REPLACE FUNCTION tsql.next_rowversion() RETURNS bytea LANGUAGE sql VOLATILE AS
+  $f$SELECT substr(decode(md5(random()::text || clock_timestamp()::text || txid_current()::text), 'hex'), 1, 8)$f$;
 CREATE OR REPLACE FUNCTION tsql.bump_rowversion() RETURNS trigger LANGUAGE plpgsql AS $f$
 BEGIN
   NEW := jsonb_populate_record(NEW, jsonb_build_object(TG_ARGV[0], '\x' || encode(tsql.next_rowversion(), 'hex')));
@@ -447,6 +448,14 @@ BEGIN
   END IF;
 END $f$;
 
+CREATE OR REPLACE FUNCTION tsql.name_default(text, text, text) RETURNS void LANGUAGE plpgsql VOLATILE AS $f$
+DECLARE t regclass := $1::regclass; n smallint; d text;
+BEGIN
+  SELECT attnum INTO n FROM pg_attribute WHERE attrelid = t AND attname = lower($2);
+  d := coalesce(col_description(t, n), $2 || E'\t');
+  EXECUTE format('COMMENT ON COLUMN %s.%I IS %L', t, lower($2), split_part(d, E'\t', 1) || E'\t' || split_part(d, E'\t', 2) || E'\t' || $3);
+END $f$;
+
 -- server, database and session
 CREATE OR REPLACE FUNCTION tsql.db_id(text DEFAULT NULL) RETURNS integer LANGUAGE sql STABLE AS $f$
   SELECT database_id FROM sys.databases WHERE name = coalesce($1, current_database()) $f$;
@@ -618,7 +627,7 @@ CREATE OR REPLACE VIEW sys.check_constraints AS
   SELECT o.*, false AS is_disabled, false AS is_not_trusted, NULL::integer AS parent_column_id, pg_get_constraintdef(k.oid)::citext AS definition
     FROM sys.objects o JOIN pg_constraint k ON k.oid = o.object_id::oid WHERE o.type = 'C';
 CREATE OR REPLACE VIEW sys.default_constraints AS
-  SELECT ('DF_' || c.relname || '_' || a.attname)::citext AS name, d.oid::int AS object_id, tsql.sid(c.relnamespace) AS schema_id,
+  SELECT coalesce(nullif(split_part(col_description(c.oid, a.attnum), E'\t', 3), ''), 'DF_' || c.relname || '_' || a.attname)::citext AS name, d.oid::int AS object_id, tsql.sid(c.relnamespace) AS schema_id,
          c.oid::int AS parent_object_id, 'D'::citext AS type, 'DEFAULT_CONSTRAINT'::citext AS type_desc, a.attnum::int AS parent_column_id,
          ('(' || pg_get_expr(d.adbin, d.adrelid) || ')')::citext AS definition, false AS is_system_named
     FROM pg_attrdef d JOIN pg_class c ON c.oid = d.adrelid JOIN pg_attribute a ON a.attrelid = d.adrelid AND a.attnum = d.adnum;
