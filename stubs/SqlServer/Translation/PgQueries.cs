@@ -221,6 +221,15 @@ namespace SqlServerStandIn.Translation
                         _ => TableRef(u.FirstTableReference) + " LEFT JOIN LATERAL " + TableRef(u.SecondTableReference) + " ON true",
                     };
                 case JoinParenthesisTableReference p: return "(" + TableRef(p.Join) + ")";
+                case UnpivotedTableReference up:
+                {
+                    // UNPIVOT (v FOR a IN (c1, c2)): a lateral VALUES list of (name, value) per row, NULL values left out
+                    var rows = string.Join(", ", up.InColumns.Select(c => "(" + Lit(c.MultiPartIdentifier.Identifiers.Last().Value) + ", " + Column(c) + ")"));
+                    var a = Q(up.PivotColumn.Value);
+                    var v = Q(up.ValueColumn.Value);
+                    return TableRef(up.TableReference) + " CROSS JOIN LATERAL (SELECT * FROM (VALUES " + rows + ") AS \"__u\" (" + a + ", " + v + ") WHERE " + v + " IS NOT NULL) AS "
+                        + (up.Alias != null ? Q(up.Alias.Value) : "\"__unpivot\"");
+                }
                 case SchemaObjectFunctionTableReference f:
                     return Obj(f.SchemaObject) + "(" + string.Join(", ", f.Parameters.Select(x => Expr(x))) + ")" + AliasCols(f);
                 case GlobalFunctionTableReference gf:
