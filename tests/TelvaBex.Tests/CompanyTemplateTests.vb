@@ -30,7 +30,7 @@ Public Class CompanyTemplateTests
             Find(Of DevExpress.XtraEditors.ComboBoxEdit)(wizard, "SystemType").SelectedIndex = 0
             Find(Of Button)(wizard, "NextButton").PerformClick()
             Dim opened = Noting(wizard, Sub() Find(Of Button)(wizard, "FinishButton").PerformClick())
-            Assert.False(wizard.Visible, Find(Of Control)(wizard, "StatusLabel").Text & " | " & String.Join(" | ", opened))
+            Assert.False(wizard.Visible, If(wizard.IsDisposed, "", Find(Of Control)(wizard, "StatusLabel").Text & " | " & String.Join(" | ", opened)))
         End Using
 
         Dim data = CType(Member("OBJ"), SilaDataAccess)
