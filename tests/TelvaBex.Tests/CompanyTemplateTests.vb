@@ -20,32 +20,48 @@ Public Class CompanyTemplateTests
     <Fact>
     Public Sub NewCompanyIsBuiltFromTheTemplateAndTheSignInReadsItsSettings()
         Dim settings = CType(GetType(FrmNewCompany).Assembly.GetType("TelvaBex.My.MySettings", True).GetProperty("Default").GetValue(Nothing), ApplicationSettingsBase)
-        settings("server_name") = "127.0.0.1" : settings("name_sa") = "sa" : settings("pas_sa") = "Telva.Local1" : settings("Company_db") = "A_TelvaBex"
-        settings("serverCn") = "Data Source=127.0.0.1;Initial Catalog=master;User ID=sa;Password=Telva.Local1"
+        Dim names = {"server_name", "name_sa", "pas_sa", "Company_db", "serverCn"}
+        Dim saved = names.Select(Function(n) settings(n)).ToList()
         Dim database = "TplTest" & Guid.NewGuid().ToString("N").Substring(0, 8)
-        Using wizard As New FrmNewCompany()
-            Noting(wizard, AddressOf wizard.Show)
-            Find(Of Control)(wizard, "TXT_NAME").Text = "Template test"
-            Find(Of Control)(wizard, "TXT_DATABASE").Text = database
-            Find(Of DevExpress.XtraEditors.ComboBoxEdit)(wizard, "SystemType").SelectedIndex = 0
-            Find(Of Button)(wizard, "NextButton").PerformClick()
-            Dim opened = Noting(wizard, Sub() Find(Of Button)(wizard, "FinishButton").PerformClick())
-            Assert.False(wizard.Visible, If(wizard.IsDisposed, "", Find(Of Control)(wizard, "StatusLabel").Text & " | " & String.Join(" | ", opened)))
-        End Using
+        Try
+            settings("server_name") = "127.0.0.1" : settings("name_sa") = "sa" : settings("pas_sa") = "Telva.Local1" : settings("Company_db") = "A_TelvaBex"
+            settings("serverCn") = "Data Source=127.0.0.1;Initial Catalog=master;User ID=sa;Password=Telva.Local1"
+            Using wizard As New FrmNewCompany()
+                Noting(wizard, AddressOf wizard.Show)
+                Find(Of Control)(wizard, "TXT_NAME").Text = "Template test"
+                Find(Of Control)(wizard, "TXT_DATABASE").Text = database
+                Find(Of DevExpress.XtraEditors.ComboBoxEdit)(wizard, "SystemType").SelectedIndex = 0
+                Find(Of Button)(wizard, "NextButton").PerformClick()
+                Dim opened = Noting(wizard, Sub() Find(Of Button)(wizard, "FinishButton").PerformClick())
+                Assert.False(wizard.Visible, If(wizard.IsDisposed, "", Find(Of Control)(wizard, "StatusLabel").Text & " | " & String.Join(" | ", opened)))
+            End Using
 
-        Dim data = CType(Member("OBJ"), SilaDataAccess)
-        If data.SQLconn.State <> ConnectionState.Closed Then data.SQLconn.Close()
-        data.LocalConnection("127.0.0.1", database, "sa", "Telva.Local1", False)
-        Assert.Equal(ConnectionState.Open, data.SQLconn.State)
-        Using login As New FrmLogin()
-            Find(Of Control)(login, "UserNo").Text = "1"
-            Session.GetProperty("User").SetValue(Nothing, "1")
-            login.User_Setting()
-            login.Prog_Setting()
-            login.Tree_Setting()
-        End Using
-        Assert.Equal(CStr(Member("TelvaBexVersion")), CStr(CType(Member("ProgDr"), DataRow)("VerNumber")))
-        Assert.True(CBool(CType(Member("UserDr"), DataRow)("BarSecurity")))
-        Assert.Equal(9L, CLng(CType(Member("TreeDr"), DataRow)("TreeID_Customer")))
+            Dim data = CType(Member("OBJ"), SilaDataAccess)
+            If data.SQLconn.State <> ConnectionState.Closed Then data.SQLconn.Close()
+            data.LocalConnection("127.0.0.1", database, "sa", "Telva.Local1", False)
+            Assert.Equal(ConnectionState.Open, data.SQLconn.State)
+            Using login As New FrmLogin()
+                Find(Of Control)(login, "UserNo").Text = "1"
+                Session.GetProperty("User").SetValue(Nothing, "1")
+                login.User_Setting()
+                login.Prog_Setting()
+                login.Tree_Setting()
+            End Using
+            Assert.Equal(CStr(Member("TelvaBexVersion")), CStr(CType(Member("ProgDr"), DataRow)("VerNumber")))
+            Assert.True(CBool(CType(Member("UserDr"), DataRow)("BarSecurity")))
+            Assert.Equal(9L, CLng(CType(Member("TreeDr"), DataRow)("TreeID_Customer")))
+        Finally
+            ' The settings go back and the test's company is dropped and unregistered, so later tests see the machine as before.
+            For i = 0 To names.Length - 1 : settings(names(i)) = saved(i) : Next
+            Dim data = CType(Member("OBJ"), SilaDataAccess)
+            If data.SQLconn IsNot Nothing AndAlso data.SQLconn.State <> ConnectionState.Closed Then data.SQLconn.Close()
+            SqlClient.SqlConnection.ClearAllPools()
+            Using connection As New SqlClient.SqlConnection("Data Source=127.0.0.1;Initial Catalog=master;User ID=sa;Password=Telva.Local1"),
+                  drop As New SqlClient.SqlCommand("IF OBJECT_ID(N'A_TelvaBex.dbo.COMPANY') IS NOT NULL DELETE A_TelvaBex.dbo.COMPANY WHERE databasename = @Name; IF DB_ID(@Name) IS NOT NULL EXEC(N'DROP DATABASE [' + @Name + N']')", connection)
+                drop.Parameters.AddWithValue("@Name", database)
+                connection.Open()
+                drop.ExecuteNonQuery()
+            End Using
+        End Try
     End Sub
 End Class

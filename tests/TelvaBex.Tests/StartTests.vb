@@ -2,29 +2,37 @@ Imports System.Windows.Forms
 Imports TelvaBex
 
 Public Class StartTests
-    ' No registry server answers on this machine: the company screen shows an empty list and
-    ' its own message instead of failing.
+    ' No registry server answers (the settings name a port where nothing listens, put back after): the company
+    ' screen shows an empty list and its own message instead of failing.
     <Fact>
     Public Sub CompanyScreenShowsItsMessageWhenTheRegistryCannotBeReached()
+        Dim settings = CType(GetType(FrmChoseCombany).Assembly.GetType("TelvaBex.My.MySettings", True).GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
+        Dim names = {"server_name", "name_sa", "pas_sa"}
+        Dim saved = names.Select(Function(n) settings(n)).ToList()
+        settings("server_name") = "127.0.0.1,1" : settings("name_sa") = "sa" : settings("pas_sa") = "Telva.Local1"
         Dim boxes As New List(Of String)
-        Using form As New FrmChoseCombany(), closer As New Timer With {.Interval = 200}
-            ' A box that opens meanwhile (the load's own message, or an error window) is noted and closed.
-            AddHandler closer.Tick, Sub()
-                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
-                                            boxes.Add(box.GetType().Name)
-                                            box.Close()
-                                        Next
-                                    End Sub
-            closer.Start()
-            form.Show()
-            Application.DoEvents()
-            Assert.DoesNotContain(NameOf(FrmVelratoErrorDetails), boxes)
-            form.show_company(True)
-            Dim status = form.Controls.Find("ResidentStartupStatus", True).Single()
-            Assert.Equal("تعذر تحميل قائمة الشركات. تحقق من إعدادات الاتصال بقاعدة النظام، أو افتح الدعم الفني.", status.Text)
-            Dim grid = CType(form.Controls.Find("GridControl1", True).Single(), DevExpress.XtraGrid.GridControl)
-            Assert.Equal(0, CType(grid.DataSource, DataTable).Rows.Count)
-        End Using
+        Try
+            Using form As New FrmChoseCombany(), closer As New Timer With {.Interval = 200}
+                ' A box that opens meanwhile (the load's own message, or an error window) is noted and closed.
+                AddHandler closer.Tick, Sub()
+                                            For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                                                boxes.Add(box.GetType().Name)
+                                                box.Close()
+                                            Next
+                                        End Sub
+                closer.Start()
+                form.Show()
+                Application.DoEvents()
+                Assert.DoesNotContain(NameOf(FrmVelratoErrorDetails), boxes)
+                form.show_company(True)
+                Dim status = form.Controls.Find("ResidentStartupStatus", True).Single()
+                Assert.Equal("تعذر تحميل قائمة الشركات. تحقق من إعدادات الاتصال بقاعدة النظام، أو افتح الدعم الفني.", status.Text)
+                Dim grid = CType(form.Controls.Find("GridControl1", True).Single(), DevExpress.XtraGrid.GridControl)
+                Assert.Equal(0, CType(grid.DataSource, DataTable).Rows.Count)
+            End Using
+        Finally
+            For i = 0 To names.Length - 1 : settings(names(i)) = saved(i) : Next
+        End Try
     End Sub
 
     ' The licence server's host is the shipped ActivationServerHost setting, this machine, not the code's own address.
